@@ -1,0 +1,55 @@
+Option Strict Off
+Option Explicit On
+Imports Solroza.Banking.CBS.CBSData.dAltFriday
+''' <summary>
+''' Business wrapper for the alternate Friday date settings. Each call uses a new dAltFriday and
+''' rethrows failures through VSTLError.
+''' </summary>
+Public Class bAltFriday
+    Inherits Solroza.Banking.CBS.CBSProc.BusinessCommon
+
+    Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bAltFriday" 'Module Name
+
+    ''' <summary>
+    ''' An omitted BaseDate calls the parameterless overload, so the data layer never receives
+    ''' Nothing as a base date.
+    ''' </summary>
+    Public Function FillFridayDateGrid(Optional ByVal BaseDate As Object = Nothing) As DataTable
+        Try
+            Dim dasalt As New Solroza.Banking.CBS.CBSData.dAltFriday
+            If IsNothing(BaseDate) Then
+                Return dasalt.FillFridayDateGrid()
+            Else
+                Return dasalt.FillFridayDateGrid(BaseDate)
+            End If
+        Catch ex As Exception
+            Throw VSTLError(ex, "FillFridayDateGrid", gModuleName)
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' The three dates arrive as Integers and are passed unchanged, and nAmount is a Double. The
+    ''' data layer's result is returned directly.
+    ''' </summary>
+    Public Function InsertUpdateData(ByVal nBASEDate As Integer, ByVal nFromDate As Integer, ByVal nToDate As Integer, ByVal nAmount As Double) As Boolean
+        Try
+            Dim dasalt As New Solroza.Banking.CBS.CBSData.dAltFriday
+            Return dasalt.InsertUpdateData(nBASEDate, nFromDate, nToDate, nAmount)
+        Catch ex As Exception
+            Throw VSTLError(ex, "InsertUpdateData", gModuleName)
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' mP1 is passed to the data layer as received.
+    ''' </summary>
+    Public Function DeleteBaseFriday(ByVal mP1 As Object) As Boolean
+        Try
+            Dim dasalt As New Solroza.Banking.CBS.CBSData.dAltFriday
+            Return dasalt.DeleteBaseFriday(mP1)
+        Catch ex As Exception
+            Throw VSTLError(ex, "DeleteBaseFriday", gModuleName)
+        End Try
+    End Function
+
+End Class

@@ -1,0 +1,226 @@
+Imports System.Data.SqlClient
+Imports System.Data
+Imports Solroza.Banking.CBS.Enums.EnumClass
+Imports Solroza.Banking.CBS.CBSData
+
+''' <summary>
+''' Business object for one scanned cheque record, looked up by Auto, TrnDate and BranchCode. The
+''' front and back images move between the properties and the row in chunks of conChunkSize.
+''' </summary>
+Public Class bIWChqImage
+    Inherits BusinessCommon
+
+    'Declaration part
+    Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bIWChqImage"
+
+    Private mvarAuto As Integer
+    Private mvarTrnDate As Object
+    Private mvarBranchCode As Integer
+    Private mvarFrontSide As Object
+    Private mvarBackSide As Object
+    ''' <summary>
+    ''' Chunk length in characters, used both for writing and for reading the images.
+    ''' </summary>
+    Private Const conChunkSize As Short = 5000
+    Private rsMain As DataTable
+    Private dr As DataRow
+
+    Public Property Auto_Renamed() As Integer
+        Get
+            Auto_Renamed = mvarAuto
+        End Get
+        Set(ByVal value As Integer)
+            mvarAuto = value
+        End Set
+    End Property
+    Public Property TrnDate() As Object
+        Get
+            TrnDate = mvarTrnDate
+        End Get
+        Set(ByVal value As Object)
+            mvarTrnDate = value
+        End Set
+    End Property
+
+    Public Property BranchCode() As Integer
+        Get
+            BranchCode = mvarBranchCode
+        End Get
+        Set(ByVal value As Integer)
+            mvarBranchCode = value
+        End Set
+    End Property
+
+    Public Property FrontSide() As Object
+        Get
+            FrontSide = mvarFrontSide
+        End Get
+        Set(ByVal value As Object)
+            mvarFrontSide = value
+        End Set
+    End Property
+    Public Property BackSide() As Object
+        Get
+            BackSide = mvarBackSide
+        End Get
+        Set(ByVal value As Object)
+            mvarBackSide = value
+        End Set
+    End Property
+    Private Sub FillProperties()
+        'Purpose : This function will set the values from rs to all properties
+        Try
+
+            ' A null Auto or BranchCode becomes 0, and a null TrnDate stays DBNull.
+            Auto_Renamed = IIf(IsDBNull(rsMain.Rows(0).Item("Auto").Value) = True, 0, rsMain.Rows(0).Item("Auto").Value)
+            TrnDate = IIf(IsDBNull(rsMain.Rows(0).Item("TrnDate").Value) = True, DBNull.Value, rsMain.Rows(0).Item("TrnDate").Value)
+            BranchCode = IIf(IsDBNull(rsMain.Rows(0).Item("BranchCode").Value) = True, 0, rsMain.Rows(0).Item("BranchCode").Value)
+            FillImageFromRS(mvarFrontSide, 1)
+            FillImageFromRS(mvarBackSide, 2)
+        Catch ex As Exception
+            Throw VSTLError(ex, "FillProperties", g_modName)
+        End Try
+    End Sub
+    Private Sub FillRs()
+        'Purpose : This function will set the values from properties to rs
+        Try
+
+            dr = rsMain.Rows(0)
+            ' Zero is written back as DBNull, the reverse of FillProperties, so 0 and null count
+            ' as the same value for Auto and BranchCode.
+            dr("Auto").Value = IIf(Auto_Renamed = 0, DBNull.Value, Auto_Renamed)
+            dr("TrnDate").Value = TrnDate
+            dr("BranchCode").Value = IIf(BranchCode = 0, DBNull.Value, BranchCode)
+            FillRsWithImages(mvarFrontSide, 1)
+            FillRsWithImages(mvarBackSide, 2)
+            Exit Sub
+        Catch ex As Exception
+            Throw VSTLError(ex, "FillRs", g_modName)
+        End Try
+    End Sub
+
+    Public Function GetRecord(ByVal pAuto As Integer, ByVal pTrnDate As Object, ByVal pBranchCode As Integer) As Boolean
+        'Purpose : This function will get the data
+        'Inputs  : It takes the key field values
+        'Outputs : If Function returns true then sucessful. The data is in respective properites
+        '          If Function returns false, then there is error. Properties data is to be ignored
+        Dim dbRecord As dIWChqImage
+        Try
+            dbRecord = New dIWChqImage
+            rsMain = dbRecord.GetRecord(pAuto, pTrnDate, pBranchCode, Nothing)
+            ' False is returned only when no row matches, and the properties then keep their
+            ' earlier values. Errors are rethrown through VSTLError rather than returned as False.
+            If rsMain.Rows.Count = 0 Then Exit Function
+            FillProperties()
+            GetRecord = True
+        Catch ex As Exception
+            Throw VSTLError(ex, "GetRecord", g_modName)
+        Finally
+            dbRecord = Nothing
+        End Try
+    End Function
+    Public Function InsertUpdateRecord(ByRef UpdateMode As DataUpdateEnum) As Boolean
+        'Purpose : This function will Insert/update the data
+        'Inputs  : It takes the key field values
+        'Outputs : If Function returns true then sucessful. The data is in respective properites
+        '          If Function returns false, then there is error. Properties data is to be ignored
+        Dim dbRecord As dIWChqImage
+        Try
+            dbRecord = New dIWChqImage
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.enuInsert Then
+                ' GetRecord with Auto 0 reloads rsMain from the data layer before a new row is
+                ' added. FillRs writes into Rows(0), so the added row is the one filled only when
+                ' that lookup returns no rows.
+                GetRecord(0, mvarTrnDate, mvarBranchCode)
+                dr = rsMain.NewRow
+                rsMain.Rows.Add(dr)
+            End If
+            FillRs()
+            InsertUpdateRecord = dbRecord.InsertUpdateRecord(rsMain)
+            ' Properties are refreshed from the row only after a successful save.
+            If InsertUpdateRecord Then
+                FillProperties()
+            End If
+            Exit Function
+        Catch ex As Exception
+            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+        Finally
+            dbRecord = Nothing
+        End Try
+    End Function
+
+    Private Sub FillRsWithImages(ByRef myImage As Object, ByVal ImageType As Short)
+        Dim tmpSize As Integer
+        Dim tmpPtr As Integer
+        Dim tmpImage As Object
+        Try
+            tmpPtr = 0
+            ' A null or missing image leaves the column as it is, and nothing is appended.
+            If IsDBNull(myImage) Or IsNothing(myImage) Then
+                Exit Sub
+            End If
+            tmpSize = Len(myImage)
+            Do Until tmpPtr >= tmpSize
+                ' Mid is 1-based, hence tmpPtr + 1. A 12000-character image is sent as three
+                ' chunks starting at 1, 5001 and 10001, and the last chunk holds 2000 characters.
+                tmpImage = Mid(myImage, tmpPtr + 1, conChunkSize)
+                If ImageType = 1 Then
+                    rsMain.Rows(0).Item("FrontSide").AppendChunk(tmpImage)
+                ElseIf ImageType = 2 Then
+                    rsMain.Rows(0).Item("BackSide").AppendChunk(tmpImage)
+                End If
+                tmpPtr = tmpPtr + conChunkSize
+            Loop
+            Exit Sub
+        Catch ex As Exception
+            Throw VSTLError(ex, "FillRsWithImages", g_modName)
+        Finally
+            tmpImage = Nothing
+        End Try
+    End Sub
+
+    Private Sub FillImageFromRS(ByRef myImage As Object, ByVal ImageType As Short)
+        Dim tmpSize As Integer
+        Dim tmpPtr As Integer
+        Dim tmpImage As Object
+        Try
+            tmpImage = DBNull.Value
+            tmpPtr = 0
+
+            ' Side 1 is FrontSide and side 2 is BackSide. Any other number leaves tmpSize at 0 and
+            ' gives an empty string.
+            If ImageType = 1 Then
+                If IsDBNull(rsMain.Rows(0).Item("FrontSide").Value) Then
+                    myImage = DBNull.Value
+                    Exit Sub
+                End If
+                tmpSize = rsMain.Rows(0).Item("FrontSide").ActualSize
+            ElseIf ImageType = 2 Then
+                If IsDBNull(rsMain.Rows(0).Item("BackSide").Value) Then
+                    myImage = DBNull.Value
+                    Exit Sub
+                End If
+                tmpSize = rsMain.Rows(0).Item("BackSide").ActualSize
+            End If
+
+            ' Starting from an empty string lets each chunk be joined on. Reads run ceiling(size /
+            ' 5000) times, so an ActualSize of 12000 takes three reads.
+            myImage = ""
+            Do Until tmpPtr >= tmpSize
+                If ImageType = 1 Then
+                    tmpImage = rsMain.Rows(0).Item("FrontSide").GetChunk(conChunkSize)
+                ElseIf ImageType = 2 Then
+                    tmpImage = rsMain.Rows(0).Item("BackSide").GetChunk(conChunkSize)
+                End If
+                myImage = myImage & tmpImage
+                tmpPtr = tmpPtr + conChunkSize
+            Loop
+            Exit Sub
+        Catch ex As Exception
+            Throw VSTLError(ex, "FillValuesFromRS", g_modName)
+        Finally
+            tmpImage = Nothing
+        End Try
+    End Sub
+
+End Class

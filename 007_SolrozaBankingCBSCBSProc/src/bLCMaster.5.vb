@@ -1,0 +1,123 @@
+Imports Solroza.Banking.CBS.Enums.EnumClass
+Imports Solroza.Banking.CBS.CBSData
+Partial Public Class bLCMaster
+    Inherits BusinessCommon
+#Region "Properties"
+#End Region
+
+#Region "VoucherGeneration"
+    ''' <summary>
+    ''' Fills and validates one system-generated voucher on objDaily, inserting it unless
+    ''' mOnlyValidate is True. Returns False when validation fails; exceptions are rethrown wrapped
+    ''' with the module name.
+    ''' </summary>
+    Private Function VoucherGeneration(ByRef objDaily As bDailyTransactions, ByVal pBranchId As Integer, ByVal mAcNo As Double, ByVal mAcType As Integer, ByVal mLedger As Integer, ByVal mAmout As Double, ByVal mCrDrType As TransactionNatureEnum, ByVal mParticulars As String, ByVal mOperatorId As Integer, ByVal mTerminalId As Integer, ByRef mErrorStr As String, ByRef mTDBatchNumber As Integer, ByRef mScrollID As Integer, ByVal mOnlyValidate As Boolean, Optional ByVal pStaxAmount As Decimal = 0) As Boolean
+        Try
+            With objDaily
+                .InitTrn()
+                .AcNo = mAcNo
+                .Amount = mAmout
+                .BranchCode = pBranchId
+                .CrDr = mCrDrType
+                .AcType = mAcType
+                .TrnType = TransactionTypesEnum.ClgTransaction
+                .Particulars = mParticulars
+                .EntryNode = mTerminalId
+                .Authorised = TrueFalseEnum.Yes
+
+                .OperatorID = mOperatorId
+                .Supervisor = mOperatorId
+                .AuthorisationNode = mTerminalId
+                .AuthorisationTime = Now
+                .LedgerNumber = mLedger
+                .VoucherNumber = 1
+                .VoucherTakenFrom = ModuleTypesEnum.ClearingModule
+                .VoucherType = VoucherTypesEnum.MiscTrn
+
+                .TrnProcessType = TransProcessEnum.iCBS
+
+                .DepositNumber = 0
+                .SystemGenerated = TrueFalseEnum.Yes
+                ' Service tax info is set only for a nonzero amount.
+                If pStaxAmount <> 0 Then
+                    .ServiceTaxVoucherInfo = pStaxAmount
+                End If
+
+                ' Only positive numbers are copied; zero or negative leaves whatever InitTrn set.
+                If mTDBatchNumber > 0 Then
+                    .TDBatchNumber = mTDBatchNumber
+                End If
+
+                If mScrollID > 0 Then
+                    .ScrollID = mScrollID
+                End If
+
+                If Not .IsValid Then
+                    mErrorStr = mErrorStr & .ErrorStr
+                    ' An invalid voucher clears the caller's objDaily through ByRef, so it must be
+                    ' recreated before the next call. Error text is appended, keeping messages
+                    ' from earlier vouchers.
+                    objDaily = Nothing
+                    Return False
+                End If
+                ' With mOnlyValidate set, nothing is inserted and the batch and scroll arguments
+                ' stay unchanged.
+                If Not mOnlyValidate Then
+                    .InsertUpdateRecord(DataUpdateEnum.Insert)
+                    ' A zero batch number means this is the first voucher of the set. The number
+                    ' assigned on insert goes back through the ByRef argument and into
+                    ' lcTdBatchNumber, so later calls that pass it join the same batch.
+                    If mTDBatchNumber = 0 Then
+                        mTDBatchNumber = .TDBatchNumber
+                        lcTdBatchNumber = mTDBatchNumber
+                    End If
+                    ' A zero scroll ID likewise takes the value the insert assigned; a
+                    ' caller-supplied ID is kept.
+                    If mScrollID = 0 Then
+                        mScrollID = .ScrollID
+                        lcScrollId = mScrollID
+                    End If
+                End If
+            End With
+            Return True
+        Catch ex As Exception
+            Throw VSTLError(ex, "VoucherGeneration", gModuleName)
+        End Try
+
+    End Function
+#End Region
+    Public Function RejectRecord(pLcNo As Double, pModuleId As LC_Module_Type, pSupervisor As Integer, pAuthoDate As Object, pAuthoNode As Integer) As Boolean
+        Dim lcdata As dLCMaster
+        Try
+            lcdata = New dLCMaster
+            Return lcdata.RejectRecord(pLcNo, pModuleId, pSupervisor, pAuthoDate, pAuthoNode)
+        Catch ex As Exception
+            Throw VSTLError(ex, "RejectRecord", gModuleName)
+        Finally
+            lcdata = Nothing
+        End Try
+    End Function
+    Public Overloads Function CheckLCLimit(pLcNo As Double, pLimitAcNo As Long, pLimitNo As Integer, pAmount As Double, pModuleId As LC_Module_Type, pTrnType As Integer) As Double
+        Dim lcdata As dLCMaster
+        Try
+            lcdata = New dLCMaster
+            Return lcdata.CheckLCLimit(pLcNo, pLimitAcNo, pLimitNo, pAmount, pModuleId, pTrnType)
+
+        Catch ex As Exception
+            Throw VSTLError(ex, "CheckLCLimit", gModuleName)
+        Finally
+            lcdata = Nothing
+        End Try
+    End Function
+    Public Overloads Function UpdateCBSLimit(pLcNo As Double, pLimitAcNo As Long, pLimitNo As Integer, pAmount As Double, pTrnType As Integer, pModuleId As LC_Module_Type) As Boolean
+        Dim lcdata As dLCMaster
+        Try
+            lcdata = New dLCMaster
+            Return lcdata.UpdateCBSLimit(pLcNo, pLimitAcNo, pLimitNo, pAmount, pTrnType, pModuleId)
+        Catch ex As Exception
+            Throw VSTLError(ex, "UpdateCBSLimit", gModuleName)
+        Finally
+            lcdata = Nothing
+        End Try
+    End Function
+End Class

@@ -1,0 +1,373 @@
+Option Strict Off
+Option Explicit On
+
+
+Imports System.Data.OleDb
+Imports System.Data.SqlClient
+Imports Solroza.Banking.CBS.Enums
+Imports Solroza.Banking.CBS.CBSData
+Imports Solroza.Banking.CBS.Utils
+
+
+''' <summary>
+''' Business object for one credit line of a forward-clearing transaction; it loads, saves and
+''' checks the credit account.
+''' </summary>
+Public Class bTrnFwdClgMultipleCredit
+	Inherits BusinessCommon
+
+	Private Const g_modName As String = "Solroza.Banking.CBS.CBSProc." & "bTrnFwdClgMultipleCredit"
+    Public ErrorStr As String
+
+	'local variable to hold property values
+	Private mvarAuto As Integer 'local copy
+	Private mvarTrnDate As Object 'local copy
+	Private mvarBranchCode As Integer 'local copy
+	Private mvarCreditID As Short 'local copy
+	Private mvarAcno As Double 'local copy
+	Private mvarCreditAcno As Double 'local copy
+	Private mvarAmount As Decimal 'local copy
+	Private mvarCreditVoucherNature As Short 'local copy
+	Private mvarCreditVoucherRefer As String 'local copy
+	Private mvarCreditSingleSlip As Short 'local copy
+	Private mvarCreditDate As Object 'local copy
+	Private mvarParticulars As String 'local copy
+	Private mvarMergeStatus As Short 'local copy
+	Private mvarValueAuto As Integer 'local copy
+	Private mvarValueDate As Object 'local copy
+    Private mvarCrAcnoName As String
+
+	Private rsMain As DataTable
+	Private dr As DataRow
+
+
+	Public Property Auto_Renamed() As Integer
+		Get
+			Auto_Renamed = mvarAuto
+		End Get
+		Set(ByVal Value As Integer)
+			mvarAuto = Value
+		End Set
+	End Property
+
+
+	Public Property TrnDate() As Object
+		Get
+			TrnDate = mvarTrnDate
+		End Get
+		Set(ByVal Value As Object)
+			mvarTrnDate = Value
+		End Set
+	End Property
+
+
+	Public Property BranchCode() As Integer
+		Get
+			BranchCode = mvarBranchCode
+		End Get
+		Set(ByVal Value As Integer)
+			mvarBranchCode = Value
+		End Set
+	End Property
+
+
+	Public Property CreditID() As Short
+		Get
+			CreditID = mvarCreditID
+		End Get
+		Set(ByVal Value As Short)
+			mvarCreditID = Value
+		End Set
+	End Property
+
+
+	Public Property Acno() As Double
+		Get
+			Acno = mvarAcno
+		End Get
+		Set(ByVal Value As Double)
+			mvarAcno = Value
+		End Set
+	End Property
+
+
+	Public Property CreditAcno() As Double
+		Get
+			CreditAcno = mvarCreditAcno
+		End Get
+		Set(ByVal Value As Double)
+			mvarCreditAcno = Value
+		End Set
+	End Property
+
+
+	Public Property Amount() As Decimal
+		Get
+			Amount = mvarAmount
+		End Get
+		Set(ByVal Value As Decimal)
+			mvarAmount = Value
+		End Set
+	End Property
+
+
+	Public Property CreditVoucherNature() As Short
+		Get
+			CreditVoucherNature = mvarCreditVoucherNature
+		End Get
+		Set(ByVal Value As Short)
+			mvarCreditVoucherNature = Value
+		End Set
+	End Property
+
+
+	Public Property CreditVoucherRefer() As String
+		Get
+			CreditVoucherRefer = mvarCreditVoucherRefer
+		End Get
+		Set(ByVal Value As String)
+			mvarCreditVoucherRefer = Value
+		End Set
+	End Property
+
+
+	Public Property CreditSingleSlip() As Short
+		Get
+			CreditSingleSlip = mvarCreditSingleSlip
+		End Get
+		Set(ByVal Value As Short)
+			mvarCreditSingleSlip = Value
+		End Set
+	End Property
+
+
+	Public Property CreditDate() As Object
+		Get
+			CreditDate = mvarCreditDate
+		End Get
+		Set(ByVal Value As Object)
+			mvarCreditDate = Value
+		End Set
+	End Property
+
+
+	Public Property Particulars() As String
+		Get
+			Particulars = mvarParticulars
+		End Get
+		Set(ByVal Value As String)
+			mvarParticulars = Value
+		End Set
+	End Property
+
+
+	Public Property MergeStatus() As Short
+		Get
+			MergeStatus = mvarMergeStatus
+		End Get
+		Set(ByVal Value As Short)
+			mvarMergeStatus = Value
+		End Set
+	End Property
+
+
+	Public Property ValueAuto() As Integer
+		Get
+			ValueAuto = mvarValueAuto
+		End Get
+		Set(ByVal Value As Integer)
+			mvarValueAuto = Value
+		End Set
+	End Property
+
+
+	Public Property ValueDate() As Object
+		Get
+			ValueDate = mvarValueDate
+		End Get
+		Set(ByVal Value As Object)
+			mvarValueDate = Value
+		End Set
+	End Property
+
+    Public ReadOnly Property CreditAcName() As String
+        Get
+            Return mvarCrAcnoName
+        End Get
+    End Property
+    Private Sub FillProperties()
+
+        Try
+            ' IIf returns Object and is converted under Option Strict Off, so a stored value
+            ' outside the property's type range, such as above 32767 for a Short, throws here.
+            Auto_Renamed = IIf(IsDBNull(rsMain.Rows(0)("Auto").Value), 0, rsMain.Rows(0)("Auto").Value)
+            TrnDate = IIf(IsDBNull(rsMain.Rows(0)("TrnDate").Value), System.DBNull.Value, rsMain.Rows(0)("TrnDate").Value)
+            BranchCode = IIf(IsDBNull(rsMain.Rows(0)("BranchCode").Value), 0, rsMain.Rows(0)("BranchCode").Value)
+            CreditID = IIf(IsDBNull(rsMain.Rows(0)("CreditID").Value), 0, rsMain.Rows(0)("CreditID").Value)
+            Acno = IIf(IsDBNull(rsMain.Rows(0)("Acno").Value), 0, rsMain.Rows(0)("Acno").Value)
+            CreditAcno = IIf(IsDBNull(rsMain.Rows(0)("CreditAcno").Value), 0, rsMain.Rows(0)("CreditAcno").Value)
+            Amount = IIf(IsDBNull(rsMain.Rows(0)("Amount").Value), 0, rsMain.Rows(0)("Amount").Value)
+            CreditVoucherNature = IIf(IsDBNull(rsMain.Rows(0)("CreditVoucherNature").Value), 0, rsMain.Rows(0)("CreditVoucherNature").Value)
+            CreditVoucherRefer = IIf(IsDBNull(rsMain.Rows(0)("CreditVoucherRefer").Value), "", rsMain.Rows(0)("CreditVoucherRefer").Value)
+            CreditSingleSlip = IIf(IsDBNull(rsMain.Rows(0)("CreditSingleSlip").Value), 0, rsMain.Rows(0)("CreditSingleSlip").Value)
+            CreditDate = IIf(IsDBNull(rsMain.Rows(0)("CreditDate").Value), System.DBNull.Value, rsMain.Rows(0)("CreditDate").Value)
+            Particulars = IIf(IsDBNull(rsMain.Rows(0)("Particulars").Value), "", rsMain.Rows(0)("Particulars").Value)
+            MergeStatus = IIf(IsDBNull(rsMain.Rows(0)("MergeStatus").Value), 0, rsMain.Rows(0)("MergeStatus").Value)
+            ValueAuto = IIf(IsDBNull(rsMain.Rows(0)("ValueAuto").Value), 0, rsMain.Rows(0)("ValueAuto").Value)
+            ValueDate = IIf(IsDBNull(rsMain.Rows(0)("ValueDate").Value), System.DBNull.Value, rsMain.Rows(0)("ValueDate").Value)
+        Catch ex As Exception
+            Throw VSTLError(ex, "FillProperties", g_modName)
+        End Try
+    End Sub
+
+    Private Sub FillRs()
+
+        Try
+            dr = rsMain.Rows(0)
+
+            ' A zero or empty value is stored as DBNull, and FillProperties turns DBNull back into
+            ' zero or "", so zero cannot be saved as a real value.
+            dr("Auto").Value = IIf(Auto_Renamed = 0, System.DBNull.Value, Auto_Renamed)
+            ' Dates go through as they are, so a DBNull held in the property stores a null.
+            dr("TrnDate").Value = TrnDate
+            dr("BranchCode").Value = IIf(BranchCode = 0, System.DBNull.Value, BranchCode)
+            dr("Acno").Value = IIf(Acno = 0, System.DBNull.Value, Acno)
+            dr("CreditAcno").Value = IIf(CreditAcno = 0, System.DBNull.Value, CreditAcno)
+            dr("Amount").Value = IIf(Amount = 0, System.DBNull.Value, Amount)
+            dr("CreditVoucherNature").Value = IIf(CreditVoucherNature = 0, System.DBNull.Value, CreditVoucherNature)
+            dr("CreditVoucherRefer").Value = IIf(CreditVoucherRefer = "", System.DBNull.Value, CreditVoucherRefer)
+            dr("CreditSingleSlip").Value = IIf(CreditSingleSlip = 0, System.DBNull.Value, CreditSingleSlip)
+            dr("CreditDate").Value = CreditDate
+            dr("Particulars").Value = IIf(Particulars = "", System.DBNull.Value, Particulars)
+            dr("MergeStatus").Value = IIf(MergeStatus = 0, System.DBNull.Value, MergeStatus)
+            dr("ValueAuto").Value = IIf(ValueAuto = 0, System.DBNull.Value, ValueAuto)
+            dr("ValueDate").Value = ValueDate
+        Catch ex As Exception
+            Throw VSTLError(ex, "FillRs", g_modName)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Returns True only when a row is found; exceptions are wrapped by VSTLError with the module
+    ''' name.
+    ''' </summary>
+    Public Function GetRecord(ByVal lgAuto As Integer, ByVal vrTrnDate As Object, ByVal lgBranchId As Integer, ByVal intCrSrNo As Short) As Boolean
+
+        Dim dbTrnFwdClgMultipleCredit As dTrnForwardClgMultipleCredit
+        Try
+            dbTrnFwdClgMultipleCredit = New dTrnForwardClgMultipleCredit
+
+            rsMain = dbTrnFwdClgMultipleCredit.GetRecord(lgAuto, vrTrnDate, lgBranchId, intCrSrNo, "")
+
+            ' Any nonzero row count counts as True; with no row the properties keep their old
+            ' values, but rsMain still holds the empty table.
+            If rsMain.Rows.Count Then
+                FillProperties()
+                GetRecord = True
+            End If
+        Catch ex As Exception
+            Throw VSTLError(ex, "GetRecord", g_modName)
+        Finally
+            dbTrnFwdClgMultipleCredit = Nothing
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' For a new line or when nothing has been loaded yet, this first fetches the table and adds a
+    ''' blank row to be filled.
+    ''' </summary>
+    Public Function InsertUpdateRecord(ByRef UpdateMode As EnumClass.DataUpdateEnum) As Boolean
+
+        Dim dbTrnFwdClgMultipleCredit As dTrnForwardClgMultipleCredit
+        Try
+            dbTrnFwdClgMultipleCredit = New dTrnForwardClgMultipleCredit
+
+            ' GetRecord replaces rsMain here, and if it returns a row, FillProperties overwrites
+            ' the caller's values before FillRs copies them back.
+            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.enmUAddNew Then
+                GetRecord(0, TrnDate, BranchCode, 0)
+                dr = rsMain.NewRow
+
+                rsMain.Rows.Add(dr)
+            End If
+            ' FillRs always writes Rows(0), so the added row is only the one filled when the table
+            ' came back empty.
+            FillRs()
+
+            InsertUpdateRecord = dbTrnFwdClgMultipleCredit.InsertUpdateRecord(rsMain)
+
+            If InsertUpdateRecord Then
+            End If
+        Catch ex As Exception
+            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+        Finally
+            dbTrnFwdClgMultipleCredit = Nothing
+        End Try
+    End Function
+	''' <summary>
+	''' Returns False when the credit account is missing, not found, closed or locked, with the
+	''' reasons collected in ErrorStr.
+	''' </summary>
+	Public Function IsValid() As Boolean
+
+        Try
+            ' ErrorStr is cleared only here, and IsValidAccount appends to it, so IsValidAccount
+            ' must run after this reset.
+            ErrorStr = ""
+
+            IsValid = True
+            If CreditAcno = 0 Then
+                ' Each message ends with "|", so callers can split ErrorStr into separate
+                ' messages.
+                ErrorStr = GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0071") & "|"
+                IsValid = False
+            End If
+
+            ' A negative account number skips the lookup and passes.
+            If CreditAcno > 0 Then
+                If Not IsValidAccount() Then
+                    IsValid = False
+                End If
+            End If
+        Catch ex As Exception
+            Throw VSTLError(ex, "IsValid", g_modName)
+        End Try
+    End Function
+
+	Private Function IsValidAccount() As Boolean
+        Dim dbAccounts As bAccounts
+        Dim blnOutPut As Boolean
+
+        Try
+            ' The name is cleared first, so a failed lookup leaves CreditAcName empty rather than
+            ' holding the previous account's name.
+            mvarCrAcnoName = ""
+
+            IsValidAccount = True
+
+            dbAccounts = New bAccounts
+            blnOutPut = dbAccounts.GetRecord(CreditAcno, Nothing, 0, 0.0F, True, True)
+            If Not blnOutPut Then
+                ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0072") & "|"
+                IsValidAccount = False
+            Else
+                mvarCrAcnoName = Trim(dbAccounts.Name)
+                ' Only Closed and Locked are rejected; any other status passes.
+                Select Case dbAccounts.Status
+                    Case EnumClass.AccountStatusEnum.Closed
+                        ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0073") & "|"
+                        IsValidAccount = False
+                    Case EnumClass.AccountStatusEnum.Locked
+                        ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0074") & "|"
+                        IsValidAccount = False
+                    Case Else
+                End Select
+            End If
+        Catch ex As Exception
+            Throw VSTLError(ex, "IsValidAccount", g_modName)
+        Finally
+            dbAccounts = Nothing
+        End Try
+	End Function
+
+End Class

@@ -1,0 +1,49 @@
+Option Strict Off
+Option Explicit On
+
+Imports Solroza.Banking.CBS.Enums
+Imports System.Transactions
+
+Public Class dBudget
+	Inherits DataCommon
+	
+	Private Const TableName As String = "Budget"
+	
+	' required for error handling
+	Private Const gModuleName As String = "Solroza.Banking.CBS.CBSData.dBudget"
+	
+	Public Function GetRecord(ByVal pAcNo As Double, ByVal pBranchCode As Integer, ByVal pFinancialYear As Integer) As DataTable
+		Dim sqlStr As String
+		
+		Try
+			sqlStr = dbHelper.GetSelectQuery(TableName) & " where AcNo=" & pAcNo & " and BranchCode=" & pBranchCode & " and FinancialYear=" & pFinancialYear
+			GetRecord = OpenDataTable(sqlStr, TableName, True)
+			
+		Catch exc As Exception
+			Throw VSTLError(exc, "GetRecord", gModuleName, True)
+		End Try
+	End Function
+	
+	
+	Public Function InsertUpdateRecord(ByRef dt As DataTable) As Boolean
+		Try
+			InsertUpdateRecord = UpdateDataTable(dt, True)
+			
+		Catch exc As Exception
+			Throw VSTLError(exc, "InsertUpdateRecord", gModuleName, True)
+		End Try
+	End Function
+	
+	
+	Public Function GetList(ByVal pBranchCode As Integer, ByVal pFinancialYear As Integer) As DataTable
+		Try
+			Dim sqlStr As String
+			
+			sqlStr = dbHelper.GetSelectQuery(TableName) & " where BranchCode=" & pBranchCode & " and FinancialYear=" & pFinancialYear
+			GetList = OpenDataTable(sqlStr, TableName, True)
+			
+		Catch exc As Exception
+			Throw VSTLError(exc, "GetList", gModuleName, True)
+		End Try
+	End Function
+End Class

@@ -1,0 +1,120 @@
+Option Explicit On
+
+Imports System.Data
+Imports System.Data.OracleClient
+Imports System.Drawing.Printing
+
+
+''' <summary>
+''' Collection agents in CMSCollAgentMst. Rows are never removed: a deleted agent keeps its row
+''' with status 9, and GetList shows only rows whose status is null or 0.
+''' </summary>
+Public Class dCMSCollAgentMast
+    Inherits Solroza.Banking.CBS.CBSData.DataCommon
+    Protected Const gModuleName = "Solroza.Banking.CBS.CBSData.dCMSCollAgentMast"
+    Private Const TableName = "CMSCollAgentMst"
+
+    Public Function GetRecord(ByVal pAgentCode As Integer, Optional ByRef sQuery As Object = Nothing) As System.Data.DataTable
+        Try
+            Dim sSql As String
+            If IsNothing(sQuery) Then
+                ' A supplied sQuery replaces the whole statement, and pAgentCode is then
+                ' ignored.
+                sSql = dbHelper.GetSelectQuery(TableName) & " where  CollectionAgentCode = " & pAgentCode
+            Else
+                sSql = CStr(sQuery)
+            End If
+            Return OpenDataTable(sSql, TableName, True)
+        Catch ex As Exception
+            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+        End Try
+    End Function
+    Public Function InsertUpdateRecord(ByRef rs As System.Data.DataTable) As Boolean
+        Try
+            Return UpdateDataTable(rs, True)
+        Catch ex As Exception
+            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+        End Try
+    End Function
+
+    Public Function GetAutoNo() As Integer
+        Try
+            Dim sSql As String = ""
+            Dim rs As DataTable
+            rs = New DataTable
+            ' The next code is the highest existing code plus one, so agents 1 to 7 give 8. An
+            ' empty table gives 1, because the null max becomes 0. Deleted rows still count
+            ' toward the max.
+            sSql = " select " & GetIsNullForSQL() & "(max(CollectionAgentCode),0)+1 as CollectionAgentCode from CMSCollAgentMst "
+            rs = OpenDataTable(sSql, TableName, True)
+            Return Val(rs.Rows(0).Item("CollectionAgentCode"))
+        Catch ex As Exception
+            Throw VSTLError(ex, "GetAutoNo", gModuleName, True)
+        End Try
+    End Function
+
+    Public Function GetList() As DataTable
+        Try
+            Dim sSql As String = dbHelper.GetSelectQuery(TableName) & " where " & GetIsNullForSQL() & "(status,0) = 0 "
+            Return OpenDataTable(sSql, TableName, True)
+        Catch ex As Exception
+            Throw VSTLError(ex, "GetList", gModuleName, True)
+        End Try
+    End Function
+
+    Public Function DeleteRecord(ByVal pAgentCode As Integer) As Boolean
+        Try
+            ' Soft delete. The row stays, so its code is never handed out again by GetAutoNo.
+            Dim sSql As String = "update CMSCollAgentMst set status = 9 where CollectionAgentCode = " & pAgentCode & " "
+            ExecuteQuery(sSql, True, 180)
+            Return True
+
+        Catch ex As Exception
+            Throw VSTLError(ex, "DeleteRecord", gModuleName, True)
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Despite the name, this returns agents still awaiting authorisation (Authorised null or
+    ''' 0), with their status included. If the branch uses department-wise authorisation and
+    ''' user pSpr has no department, it returns an empty table with no columns.
+    ''' </summary>
+    Public Function GetListAuthorised(ByVal pBranchCode As Integer, Optional ByVal pSpr As Integer = 0) As DataTable
+        Dim rsBnk As New DataTable
+        Dim rs As DataTable
+        Dim dUsers As Integer
+        Dim objBranch As dBranchMaster = New dBranchMaster
+
+        Dim sSql As String
+        Dim AlphaCode As String = ""
+        Try
+            rsBnk = objBranch.GetRecord(pBranchCode, Nothing)
+            ' Expects the branch to exist. With no branch row, Rows(0) throws and the error is
+            ' rethrown through VSTLError.
+            If Not IsDBNull(rsBnk.Rows(0).Item("UserDeptWiseAutho")) Then
+                If rsBnk.Rows(0).Item("UserDeptWiseAutho") = iCBSEnums.UserDeptWiseAutho.UsedFor Then
+                    dUsers = ExecuteScalar("select " & GetIsNullForSQL() & "(userdeptcode,0) from users where code=" & pSpr, True)
+                    If dUsers > 0 Then
+                        AlphaCode = " and u.userdeptcode=" & dUsers & " "
+                    Else
+                        rs = New DataTable
+                        Return rs
+                    End If
+                End If
+            End If
+
+            ' Outer joins keep agents whose operator or corrector is not in Users; Opr or
+            ' CorrectionOpr is then null.
+            sSql = "select c.CollectionAgentCode,c.CommissionCreditAcno ,c.CustomerNumber, c.CommissionCurrency,c.Remark,u.AlphaCode as Opr,c.EntryNode ," & GetIsNullForSQL() & "(c.Status,0) as status ,u1.AlphaCode as CorrectionOpr " & _
+                    "   from CMSCollAgentMst c LEFT OUTER JOIN Users u ON c.Operator = u.Code " & _
+                    "    LEFT OUTER JOIN Users u1 ON c.CorrectionOpr = u1.Code" & _
+                    "    Where " & GetIsNullForSQL() & "(c.Authorised, 0) = 0 "
+
+            rs = OpenDataTable(sSql, TableName, True)
+        Catch ex As Exception
+            Throw VSTLError(ex, "GetListAuthorised", gModuleName, True)
+        End Try
+        GetListAuthorised = rs
+    End Function
+
+End Class
