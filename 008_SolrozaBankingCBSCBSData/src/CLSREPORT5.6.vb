@@ -187,7 +187,7 @@ Partial Public Class clsReport5
 
         Catch ex As Exception
             ' Any failure is wrapped with the method and module name and rethrown to the caller.
-            Throw VSTLError(ex, "GetStopPaymentScroll ", g_modName, True)
+            Throw LANVOVEXError(ex, "GetStopPaymentScroll ", g_modName, True)
         End Try
 
     End Function
@@ -304,7 +304,7 @@ Partial Public Class clsReport5
             GetLimitIssueScroll = objCallReport.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLimitIssueScroll", g_modName, True)
+            Throw LANVOVEXError(ex, "GetLimitIssueScroll", g_modName, True)
         End Try
 
     End Function

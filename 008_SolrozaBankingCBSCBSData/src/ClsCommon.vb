@@ -563,7 +563,7 @@ Checked:
         Catch Excp As Exception
             ' Errors are wrapped and rethrown rather than returned, so callers must handle both an
             ' exception and a False result.
-            Throw VSTLError(Excp, "Loan_OverDue_Calculation_Table", "ClsCommon", True)
+            Throw LANVOVEXError(Excp, "Loan_OverDue_Calculation_Table", "ClsCommon", True)
         End Try
 ExitPoint:
 
@@ -1260,7 +1260,7 @@ ExitPoint:
             ResultOverDue = True
 
         Catch Excp As Exception
-            Throw VSTLError(Excp, "Loan_OverDue_Calculation_Table", "ClsCommon", True)
+            Throw LANVOVEXError(Excp, "Loan_OverDue_Calculation_Table", "ClsCommon", True)
 
         End Try
         Return ResultOverDue

@@ -383,7 +383,7 @@ Partial Public Class ClsReport1
 
                 End If
                 ' The query is logged only after it runs. A failing query goes to the outer
-                ' handler and is rethrown through VSTLError.
+                ' handler and is rethrown through LANVOVEXError.
                 mOcc = OpenDataTable(mSql, "", True)
                 AddToLog("GetOCCRegister", mSql)
                 ' An empty result is the only path that sets blndata False.
@@ -527,7 +527,7 @@ Partial Public Class ClsReport1
             GetOCCRegister = objCR.m_Report
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOCCRegister", g_modName, True)
+            Throw LANVOVEXError(ex, "GetOCCRegister", g_modName, True)
 
         End Try
 

@@ -280,7 +280,7 @@ Partial Public Class ClsReport1
         Catch ex As Exception
             ' Any error from the query or the layout lookup is wrapped with the method and module
             ' name and rethrown.
-            Throw VSTLError(ex, "GetOBCRegister", g_modName, True)
+            Throw LANVOVEXError(ex, "GetOBCRegister", g_modName, True)
         End Try
     End Function
     '---------------------------------------------------------------------------------------

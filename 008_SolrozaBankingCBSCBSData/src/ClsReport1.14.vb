@@ -173,7 +173,7 @@ Partial Public Class ClsReport1
             blndata = True
             Return objReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOCCOperations", g_modName, True)
+            Throw LANVOVEXError(ex, "GetOCCOperations", g_modName, True)
         End Try
     End Function
 

@@ -42,7 +42,7 @@ Partial Public Class ClsReport1
         Dim RptTrnDetail As New DataTable
         Dim dcColsAcDetail(0) As DataColumn
 
-        ' Any exception not swallowed inside is wrapped by VSTLError with the function and
+        ' Any exception not swallowed inside is wrapped by LANVOVEXError with the function and
         ' module name and thrown again. Nothing is returned in that case.
         Try
 
@@ -233,7 +233,7 @@ Partial Public Class ClsReport1
             GetTurnOver = clsRpt.m_Report
         Catch exp As Exception
             'basGen : Common VisualBasic Module
-            Throw VSTLError(exp, "GetTurnOver", g_modName, True)
+            Throw LANVOVEXError(exp, "GetTurnOver", g_modName, True)
         End Try
     End Function
 

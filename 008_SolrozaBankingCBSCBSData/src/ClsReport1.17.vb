@@ -314,7 +314,7 @@ Partial Public Class ClsReport1
 		Catch excp As Exception
 			' The exception is wrapped with the routine and module name before it is rethrown to
 			' the caller.
-			Throw basGen.VSTLError(excp, "ShowMonthlyTurnOVer", g_modName, True)
+			Throw basGen.LANVOVEXError(excp, "ShowMonthlyTurnOVer", g_modName, True)
 		Finally
             strSQL = Nothing
         End Try

@@ -285,7 +285,7 @@ Partial Public Class ClsReport1
         Catch ex As Exception
             ' Any error is wrapped with the method name and g_modName and then rethrown, so
             ' callers see an exception instead of False.
-            Throw VSTLError(ex, "GetAccountStatistics", g_modName, True)
+            Throw LANVOVEXError(ex, "GetAccountStatistics", g_modName, True)
         End Try
     End Function
 

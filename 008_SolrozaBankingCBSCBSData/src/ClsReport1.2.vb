@@ -55,7 +55,7 @@ Partial Public Class ClsReport1
                     SQL = SQL & " order by a.openingdate,a.acno"
 
                     ' The statement is logged only after the query succeeds, so a failing query
-                    ' reaches VSTLError without a log entry.
+                    ' reaches LANVOVEXError without a log entry.
                     odt = OpenDataTable(SQL, "", True)
                     AddToLog("getAcOpReg", SQL)
 
@@ -155,7 +155,7 @@ Partial Public Class ClsReport1
         Catch ex As Exception
             ' Every failure is wrapped with the method and module names and rethrown, so callers
             ' never receive a partial report on error.
-            Throw VSTLError(ex, "getAcOpReg", g_modName, True)
+            Throw LANVOVEXError(ex, "getAcOpReg", g_modName, True)
         End Try
 
     End Function
@@ -213,7 +213,7 @@ Partial Public Class ClsReport1
             End If
             Return oReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "getGuardian", g_modName, True)
+            Throw LANVOVEXError(ex, "getGuardian", g_modName, True)
         End Try
 
     End Function
@@ -286,7 +286,7 @@ Partial Public Class ClsReport1
             End If
             Return oReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "getIntroducer", g_modName, True)
+            Throw LANVOVEXError(ex, "getIntroducer", g_modName, True)
         End Try
     End Function
 
@@ -363,7 +363,7 @@ Partial Public Class ClsReport1
 
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNominees", g_modName, True)
+            Throw LANVOVEXError(ex, "GetNominees", g_modName, True)
         End Try
     End Function
 

@@ -214,7 +214,7 @@ Partial Public Class ClsReport1
         Catch ex As Exception
             ' Every failure, including a missing report object, is wrapped with the function and
             ' module name and rethrown. The caller gets an exception, not Nothing.
-            Throw VSTLError(ex, "getibitregister", g_modName, True)
+            Throw LANVOVEXError(ex, "getibitregister", g_modName, True)
         End Try
     End Function
 
@@ -295,7 +295,7 @@ Partial Public Class ClsReport1
             blnData = True
             getIBITOSRegister = clsCallRpt.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "getIBITOSRegister", g_modName, True)
+            Throw LANVOVEXError(ex, "getIBITOSRegister", g_modName, True)
         End Try
     End Function
 

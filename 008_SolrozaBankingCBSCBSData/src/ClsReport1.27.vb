@@ -532,7 +532,7 @@ Partial Public Class ClsReport1
                 Return m_Report.m_Report
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, cModName, g_modName, True)
+            Throw LANVOVEXError(ex, cModName, g_modName, True)
         Finally
             ' tmpOD stays empty on the live path, so only history runs drop it. tmpLoanOD is a
             ' real table on Oracle and is dropped here. The SQL Server # tables are

@@ -303,7 +303,7 @@ Partial Public Class ClsReport1
             GetDueRegister = mRepH.m_Report
         Catch ex As Exception
             ' Every failure is rethrown wrapped, tagged with this method's name and g_modName.
-            Throw VSTLError(ex, "GetDueRegister", g_modName, True)
+            Throw LANVOVEXError(ex, "GetDueRegister", g_modName, True)
         End Try
     End Function
 

@@ -596,7 +596,7 @@ Partial Public Class ClsReport1
             GetFDBalanceBook = rptFDBalanceBook.m_Report
             Exit Function
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetFDBalanceBook", g_modName, True)
+            Throw basGen.LANVOVEXError(ex, "GetFDBalanceBook", g_modName, True)
         Finally
             cnClose()
             If tDtOverDue.Trim <> "" Then

@@ -106,7 +106,7 @@ Partial Public Class ClsReport1
 
             Return (objListOut.m_Report)
         Catch Excp As Exception
-            Throw basGen.VSTLError(Excp, "GetDDIssueQry", g_modName, True)
+            Throw basGen.LANVOVEXError(Excp, "GetDDIssueQry", g_modName, True)
         End Try
     End Function
 End Class

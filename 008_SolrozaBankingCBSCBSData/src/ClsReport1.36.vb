@@ -111,9 +111,9 @@ Partial Public Class ClsReport1
 		Catch excep As Exception
 			
 			
-			' Any failure inside the method is passed to VSTLError with the method and module
+			' Any failure inside the method is passed to LANVOVEXError with the method and module
 			' name, and the result is thrown.
-			Throw VSTLError(excep, "getStockRegister", g_modName, True)
+			Throw LANVOVEXError(excep, "getStockRegister", g_modName, True)
 			
 		End Try
 		
@@ -292,7 +292,7 @@ Partial Public Class ClsReport1
 		Catch excep As Exception
 			
 			
-			Throw VSTLError(excep, "GetBillsReport ", g_modName, True)
+			Throw LANVOVEXError(excep, "GetBillsReport ", g_modName, True)
 			
 		End Try
 		

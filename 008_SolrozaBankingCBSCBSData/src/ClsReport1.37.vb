@@ -509,9 +509,9 @@ Partial Public Class ClsReport1
             End If
 
         Catch ex As Exception
-            ' Any other exception is wrapped by VSTLError with the function and module names, then
+            ' Any other exception is wrapped by LANVOVEXError with the function and module names, then
             ' rethrown.
-            Throw VSTLError(ex, "GetCustCheckList", g_modName, True)
+            Throw LANVOVEXError(ex, "GetCustCheckList", g_modName, True)
         Finally
             sStrSql = Nothing
         End Try

@@ -519,9 +519,9 @@ Partial Public Class ClsReport1
             Return objCallReport.m_Report
 
         Catch ex As Exception
-            ' All failures reach the caller wrapped by VSTLError, including a bad security code
+            ' All failures reach the caller wrapped by LANVOVEXError, including a bad security code
             ' list.
-            Throw VSTLError(ex, "", g_modName, True)
+            Throw LANVOVEXError(ex, "", g_modName, True)
         Finally
             mSQLString = Nothing
         End Try

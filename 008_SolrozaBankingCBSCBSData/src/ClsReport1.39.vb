@@ -279,7 +279,7 @@ Partial Public Class ClsReport1
         Catch ex As Exception
             ' The exception is wrapped with g_modName and rethrown, so callers see the module
             ' that failed.
-            Throw basGen.VSTLError(ex, "", g_modName, True)
+            Throw basGen.LANVOVEXError(ex, "", g_modName, True)
         End Try
 
     End Function

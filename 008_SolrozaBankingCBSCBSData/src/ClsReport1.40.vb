@@ -173,7 +173,7 @@ Partial Public Class ClsReport1
             blndata = True
             Return rptObj.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDCBStatement", g_modName, True)
+            Throw LANVOVEXError(ex, "GetDCBStatement", g_modName, True)
         End Try
     End Function
 

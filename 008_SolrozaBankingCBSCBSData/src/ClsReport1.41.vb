@@ -57,7 +57,7 @@ Partial Public Class ClsReport1
 
     ''' <summary>
     ''' Returns the filled report, or Nothing when the template cannot be loaded or no loan has
-    ''' activity in the period. Errors are wrapped by VSTLError and rethrown.
+    ''' activity in the period. Errors are wrapped by LANVOVEXError and rethrown.
     ''' </summary>
     Public Function GetMthlyRecovery(ByRef blndata As Boolean, ByVal varStDate As Date, ByVal varEnDate As Date, ByVal intStAcType As Short, ByVal intEnAcType As Short, ByVal intSummary As Short, ByVal mWorkingDate As Date, ByVal mBranchCode As Integer, ByVal UserId As String, ByVal TerminalId As String, _
                                              Optional ByVal lngStBranch As Object = Nothing, _
@@ -263,7 +263,7 @@ Partial Public Class ClsReport1
             GetMthlyRecovery = objRpt.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMthlyRecovery", g_modName, True)
+            Throw LANVOVEXError(ex, "GetMthlyRecovery", g_modName, True)
         Finally
 
             ' Runs on every exit, including the empty-result and error paths, so the temporary
@@ -406,7 +406,7 @@ Partial Public Class ClsReport1
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPwdRequestRegister", g_modName, True)
+            Throw LANVOVEXError(ex, "GetPwdRequestRegister", g_modName, True)
 
         End Try
         Exit Function
@@ -492,7 +492,7 @@ Partial Public Class ClsReport1
             objRpt.m_Report.Subreports("rptLoanYearSummary").Database.Tables(0).SetDataSource(varDataTable)
 
             ' Unlike the monthly report, these assignments are not wrapped, so a text object
-            ' missing from the template fails the whole call through VSTLError.
+            ' missing from the template fails the whole call through LANVOVEXError.
             CType(objRpt.m_Report.ReportDefinition.ReportObjects("txtbrname"), TextObject).Text = gStrRepHeader
 
             CType(objRpt.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), TextObject).Text = "Loan Yearwise Statement as on " & mWorkingDate.ToString("dd/MM/yyyy")
@@ -540,7 +540,7 @@ Partial Public Class ClsReport1
             GetYearlyLoanOD = objRpt.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetYearlyLoanOD", g_modName, True)
+            Throw LANVOVEXError(ex, "GetYearlyLoanOD", g_modName, True)
         End Try
         Exit Function
     End Function

@@ -375,7 +375,7 @@ Partial Public Class ClsReport1
         Catch ex As Exception
             ' Every failure, including database errors from the queries, is rethrown wrapped with
             ' the method name and g_modName. No partial report reaches the caller.
-            Throw VSTLError(ex, "GetDocumentReceiveReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GetDocumentReceiveReport", g_modName, True)
         End Try
     End Function
 End Class

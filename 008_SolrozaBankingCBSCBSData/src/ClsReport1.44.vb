@@ -84,7 +84,7 @@ Partial Public Class ClsReport1
 
         Catch ex As Exception
             ' Rethrows the wrapped error with this method's name and g_modName.
-            Throw VSTLError(ex, "GetDocumentReturnReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GetDocumentReturnReport", g_modName, True)
         End Try
     End Function
 

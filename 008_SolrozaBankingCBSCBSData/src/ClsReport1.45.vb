@@ -688,7 +688,7 @@ Partial Public Class ClsReport1
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFDSuppleBothSide", g_modName, True)
+            Throw LANVOVEXError(ex, "GetFDSuppleBothSide", g_modName, True)
         Finally
             mSubQry.Length = 0
             mSubQry = Nothing

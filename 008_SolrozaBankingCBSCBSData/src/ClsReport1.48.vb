@@ -39,7 +39,7 @@ Partial Public Class ClsReport1
         Dim tmpTableName As String
         Dim strReportOption As String = ""
         Dim clsSql As New clsSqlServer
-        ' This runs before Try, so a fromDate that cannot convert fails without VSTLError
+        ' This runs before Try, so a fromDate that cannot convert fails without LANVOVEXError
         ' wrapping and without the Finally cleanup.
         Dim strASONDate As String = GetDateStringForSQL(CDate(fromDate), False)
         ' Bank nature selects where InterestInd7 comes from and whether all-zero accounts are
@@ -53,7 +53,7 @@ Partial Public Class ClsReport1
                 Exit Function
             End If
             ' bytBaseType is spliced into IN (...) lists, so it is rebuilt from parsed
-            ' integers. A non-integer item throws, and VSTLError wraps the exception.
+            ' integers. A non-integer item throws, and LANVOVEXError wraps the exception.
             bytBaseType = GetNumericInList(bytBaseType)
             Dim tmpKey As String = ""
             Dim SubOK As String = ""
@@ -495,8 +495,8 @@ Partial Public Class ClsReport1
             End If
             getInt7 = crvDisplayReport.m_Report
         Catch ex As Exception
-            ' Any failure is rethrown wrapped by VSTLError, and Finally still cleans up.
-            Throw VSTLError(ex, "getInt7", g_modName, True)
+            ' Any failure is rethrown wrapped by LANVOVEXError, and Finally still cleans up.
+            Throw LANVOVEXError(ex, "getInt7", g_modName, True)
         Finally
             ' Finally runs on every exit, including the early Exit Function returns. It closes
             ' the Oracle connection or drops the SQL Server temp table, after the rows have

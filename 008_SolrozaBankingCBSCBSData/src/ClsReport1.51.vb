@@ -104,7 +104,7 @@ Partial Public Class ClsReport1
             blnData = True
             Return objReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDailyReoprtOfProvincesList", g_modName, True)
+            Throw LANVOVEXError(ex, "GetDailyReoprtOfProvincesList", g_modName, True)
         Finally
             ' The returned report was already evaluated before Finally runs, so clearing objReport
             ' here leaves the caller's reference intact.
@@ -175,7 +175,7 @@ Partial Public Class ClsReport1
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBankGuarnteeMarginChange", g_modName, True)
+            Throw LANVOVEXError(ex, "GetBankGuarnteeMarginChange", g_modName, True)
 
         End Try
 
@@ -230,7 +230,7 @@ Partial Public Class ClsReport1
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetBankBalanceReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GetBankBalanceReport", g_modName, True)
         End Try
 
     End Function
@@ -249,7 +249,7 @@ Partial Public Class ClsReport1
             Return dt
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetAccountTypeForBorrower", g_modName, True)
+            Throw LANVOVEXError(ex, "GetAccountTypeForBorrower", g_modName, True)
         Finally
             ' Clearing the local does not affect the table already returned to the caller.
             dt = Nothing
@@ -361,7 +361,7 @@ Partial Public Class ClsReport1
             Return objReport.m_Report
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetChqBookPrintReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GetChqBookPrintReport", g_modName, True)
         Finally
             strSql = Nothing
         End Try

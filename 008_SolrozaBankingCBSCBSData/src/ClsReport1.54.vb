@@ -109,7 +109,7 @@ Partial Public Class ClsReport1
             Return cReport.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPEPRegister", g_modName, True)
+            Throw LANVOVEXError(ex, "GetPEPRegister", g_modName, True)
         End Try
     End Function
 
@@ -214,7 +214,7 @@ Partial Public Class ClsReport1
             Return cReport.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPEPRegisterBMA", g_modName, True)
+            Throw LANVOVEXError(ex, "GetPEPRegisterBMA", g_modName, True)
         Finally
             If strQry IsNot Nothing Then
                 strQry.Length = 0
@@ -292,7 +292,7 @@ Partial Public Class ClsReport1
             blndata = True
             Return cReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAboveMonthlyIncome", g_modName, True)
+            Throw LANVOVEXError(ex, "GetAboveMonthlyIncome", g_modName, True)
         Finally
             ' Finally runs after the return value is taken, so clearing these references does not
             ' affect the document returned.

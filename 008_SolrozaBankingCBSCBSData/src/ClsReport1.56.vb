@@ -87,7 +87,7 @@ Partial Public Class ClsReport1
             blndata = True
             Return objCallReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFDBalanceBookForDiff", g_modName, True)
+            Throw LANVOVEXError(ex, "GetFDBalanceBookForDiff", g_modName, True)
         Finally
         End Try
     End Function
@@ -129,7 +129,7 @@ Partial Public Class ClsReport1
             dt = OpenDataTable(qry.ToString, "", True)
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetImpressAcView", g_modName, True)
+            Throw LANVOVEXError(ex, "GetImpressAcView", g_modName, True)
         End Try
     End Function
 
@@ -231,7 +231,7 @@ Partial Public Class ClsReport1
             End If
             Dim objtextObj As TextObject
             ' Not guarded: a template without RepTitle in this section throws and is wrapped by
-            ' VSTLError.
+            ' LANVOVEXError.
             objtextObj = objRpt.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("RepTitle")
             ' reportTitle is joined straight to "For", so callers supply any trailing space.
             objtextObj.Text = reportTitle & "For AcNo " & pFAcNo & " to " & pTAcNo & " as on " & mworkingdate.ToString("dd/MM/yyyy")
@@ -242,7 +242,7 @@ Partial Public Class ClsReport1
             blnData = True
             Return objRpt.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLargeBorrowerReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GetLargeBorrowerReport", g_modName, True)
         End Try
     End Function
 #End Region
@@ -326,7 +326,7 @@ Partial Public Class ClsReport1
             blnData = True
             Return objRpt.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAccountRiskCategoryReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GetAccountRiskCategoryReport", g_modName, True)
         End Try
     End Function
 

@@ -147,7 +147,7 @@ Partial Public Class ClsReport1
             blnData = True
             Return rptObj.m_Report
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetAccountRiskCategorySummaryReport", g_modName, True)
+            Throw basGen.LANVOVEXError(ex, "GetAccountRiskCategorySummaryReport", g_modName, True)
         End Try
     End Function
 

@@ -332,7 +332,7 @@ Partial Public Class ClsReport1
         Catch ex As Exception
             ' Every failure on the way, including a bad security code list, leaves through this
             ' single wrapping throw.
-            Throw VSTLError(ex, "GetDurationWiserReg", g_modName, True)
+            Throw LANVOVEXError(ex, "GetDurationWiserReg", g_modName, True)
         End Try
     End Function
 

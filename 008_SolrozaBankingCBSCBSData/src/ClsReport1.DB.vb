@@ -113,7 +113,7 @@ Partial Public Class ClsReport1
 
         Catch ex As Exception
             'throw handle
-            Throw VSTLError(ex, "GetPersonalizedChequeRequestReg", g_modName, True)
+            Throw LANVOVEXError(ex, "GetPersonalizedChequeRequestReg", g_modName, True)
         End Try
 
     End Function
@@ -166,7 +166,7 @@ Partial Public Class ClsReport1
             End If
         Catch ex As Exception
             'throw handle
-            Throw VSTLError(ex, "GetBuyerLCWiseRep", g_modName, True)
+            Throw LANVOVEXError(ex, "GetBuyerLCWiseRep", g_modName, True)
         End Try
 
     End Function
@@ -431,7 +431,7 @@ Partial Public Class ClsReport1
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetODAcInterestRep", g_modName, True)
+            Throw LANVOVEXError(ex, "GetODAcInterestRep", g_modName, True)
         Finally
             ' Finally runs on every exit, including the empty-result return and a thrown error.
             ' This is where the connection is closed or the Oracle work table is dropped.

@@ -398,7 +398,7 @@ Partial Public Class ClsReport2
         Catch ex As Exception
             ' Errors are wrapped with the method name and rethrown; the Finally block still cleans
             ' up.
-            Throw VSTLError(ex, "GetDicgcSumm", g_modName, True)
+            Throw LANVOVEXError(ex, "GetDicgcSumm", g_modName, True)
         Finally
             ' This runs on every exit from the Try, including the early Exit Function. It is
             ' skipped only when no work-table name was built yet.

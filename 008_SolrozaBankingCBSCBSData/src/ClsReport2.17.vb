@@ -294,7 +294,7 @@ NxtLooP:
         Catch ex As Exception
             ' Any failure outside the report-filling blocks is wrapped with the method and module
             ' name and rethrown.
-            Throw VSTLError(ex, "GetInspectionSlab", g_modName, True)
+            Throw LANVOVEXError(ex, "GetInspectionSlab", g_modName, True)
         End Try
     End Function
 

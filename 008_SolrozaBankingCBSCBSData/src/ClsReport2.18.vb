@@ -243,7 +243,7 @@ ReportErr:
             rsTmp = Nothing
             Return m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetConstitutionWise", g_modName, True)
+            Throw LANVOVEXError(ex, "GetConstitutionWise", g_modName, True)
         Finally
             ' Runs on every path, including the empty-result return and exceptions, so the work
             ' table never outlives the call. If GetReport failed, mTableName is still Nothing,

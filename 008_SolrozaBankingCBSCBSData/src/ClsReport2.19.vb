@@ -450,7 +450,7 @@ Partial Public Class ClsReport2
             dt = Nothing
         Catch ex As Exception
             ' Wrapped and rethrown. Finally still drops the temporary table.
-            Throw VSTLError(ex, ModName, g_modName, True)
+            Throw LANVOVEXError(ex, ModName, g_modName, True)
         Finally
             ' TempTab stays empty when GetReport fails, so nothing is dropped in that case.
             If Not TempTab.Trim = "" Then

@@ -318,7 +318,7 @@ Partial Public Class ClsReport2
                         End If
 
                         ' This assignment sits outside the guarded block, so a template without
-                        ' AuditOption raises an error. The error leaves through VSTLError.
+                        ' AuditOption raises an error. The error leaves through LANVOVEXError.
                         Dim ctx1 As TextObject
                         ctx1 = objReport.m_Report.ReportDefinition.ReportObjects.Item("AuditOption")
                         ctx1.Text = "Starting A/c " & mSacno & " to " & mEacno & _
@@ -347,9 +347,9 @@ Partial Public Class ClsReport2
 ErrLine:
 
         Catch ex As Exception
-            ' Every failure, including query errors, leaves as the exception built by VSTLError
+            ' Every failure, including query errors, leaves as the exception built by LANVOVEXError
             ' with the method name and g_modName.
-            Throw VSTLError(ex, "GetAuditTrial", g_modName, True)
+            Throw LANVOVEXError(ex, "GetAuditTrial", g_modName, True)
         Finally
             oSb = Nothing
             If IsNothing(mTrndata) = False Then
@@ -447,7 +447,7 @@ err1:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "getAccessLog", g_modName, True)
+            Throw LANVOVEXError(ex, "getAccessLog", g_modName, True)
         End Try
     End Function
 

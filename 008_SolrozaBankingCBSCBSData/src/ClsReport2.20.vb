@@ -130,7 +130,7 @@ Partial Public Class ClsReport2
         Catch ex As Exception
             ' The error is wrapped with the method and module name so the log shows where it came
             ' from.
-            Throw VSTLError(ex, "GetInterestRate", g_modName, True)
+            Throw LANVOVEXError(ex, "GetInterestRate", g_modName, True)
         End Try
     End Function
     ''' <summary>
@@ -223,7 +223,7 @@ Partial Public Class ClsReport2
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMRateREgister", g_modName, True)
+            Throw LANVOVEXError(ex, "GetMRateREgister", g_modName, True)
         End Try
     End Function
     ''' <summary>
@@ -349,7 +349,7 @@ Partial Public Class ClsReport2
             rh = Nothing
             cbsReport = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLienRegister", g_modName, True)
+            Throw LANVOVEXError(ex, "GetLienRegister", g_modName, True)
         End Try
     End Function
 End Class

@@ -5,7 +5,7 @@ Imports System.Data.OleDb
 Imports System.Data.OracleClient
 Imports Solroza.Banking.CBS.Enums
 Imports Solroza.Banking.CBS.Functions
-Imports Solroza.Banking.CBS.Functions.basGen
+Imports Solroza.Banking.CBS.CBSData.basGen
 Imports CBS = Solroza.Banking.CBS.Functions.Module1_DBUtil
 Imports ReportingSources
 Imports CrystalDecisions.CrystalReports.Engine
@@ -444,7 +444,7 @@ Partial Public Class ClsReport2
             dTable = Nothing
         Catch ex As Exception
             ' Errors are wrapped and rethrown, so the caller never receives a half-built report.
-            Throw VSTLError(ex, "GetLimitWise", g_modName, True)
+            Throw LANVOVEXError(ex, "GetLimitWise", g_modName, True)
         Finally
             ' The temp table is dropped on success and on failure on both engines. TemLimitSlab is
             ' set before anything can fail, so the name is always known here.

@@ -25,7 +25,7 @@ Partial Public Class ClsReport2
     ''' Column 6 is the amount, 7 the transaction id, 11 the value date, and 12 a date used for the
     ''' limit history range. The ttype, TransactionCode, BranchCode, vouchertype and chequedate
     ''' columns are read by name and must exist. Returns Nothing when no account row matches
-    ''' dblStartAcNo. Any error not swallowed by an inner Try is rethrown through basGen.VSTLError.
+    ''' dblStartAcNo. Any error not swallowed by an inner Try is rethrown through basGen.LANVOVEXError.
     ''' </summary>
     Public Function GetSinglePartyStatment(ByVal dtParty As DataTable, ByVal dblStartAcNo As Long, ByVal intAcSelection As Short, ByVal curOpBal As Decimal, ByVal mBranchCode As Integer, ByVal mWorkingDate As Date, ByVal strLmtDtl As String, ByVal strIntRate As String, ByVal strPrtyStmtRemark As String, ByVal intPrnBal As Short, ByVal intPrnChk As Short, Optional ByVal vrStDate As Object = Nothing, Optional ByVal vrEnDate As Object = Nothing, Optional ByVal pLimIntAcno As Double = 0, Optional ByRef blndata As Boolean = True, Optional ByVal mShowSecondDate As Boolean = False, Optional ByVal mBankNature As Boolean = False, Optional ByVal pNotDispIntProVch As Integer = 0, Optional ByVal intBaseType As Integer = 0, Optional ByVal StatementDate As Object = Nothing, Optional ByVal OpeningDate As Object = Nothing, Optional ByVal OpeningBalance As Decimal = 0, Optional ByVal pReportType As RptFileTypeEnum = CType(1, RptFileTypeEnum), Optional ByVal mCbsBranch As Boolean = False, Optional ByVal blnOprSpr As Boolean = False, Optional ByVal depositNo As Short = 0, Optional ByVal regionalLang As Short = 0, Optional ByVal printedBy As String = "") As ReportDocument
 
@@ -1245,7 +1245,7 @@ Partial Public Class ClsReport2
                 GetSinglePartyStatment = objReport.m_Report
             End If
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetSinglePartyStatment", g_modName, True)
+            Throw basGen.LANVOVEXError(ex, "GetSinglePartyStatment", g_modName, True)
         Finally
             ' This block runs on success and on failure. It releases only the local tables and
             ' buffers and does not touch objReport.m_Report, which is what the caller receives.

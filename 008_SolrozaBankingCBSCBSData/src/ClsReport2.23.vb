@@ -109,7 +109,7 @@ Partial Public Class ClsReport2
             blnData = True
             Return objrep.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRDForSuspTrn", g_modName, True)
+            Throw LANVOVEXError(ex, "GetRDForSuspTrn", g_modName, True)
         End Try
 Exit_Function:
     End Function
@@ -217,7 +217,7 @@ Exit_Function:
                 GetRsOfAcListForStmt = objrep.m_Report
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRsOfAcListForStmt", g_modName, True)
+            Throw LANVOVEXError(ex, "GetRsOfAcListForStmt", g_modName, True)
         Finally
             ' Runs on success and on error. The names are empty only when the failure came before
             ' they were assigned, so no drop is tried then.

@@ -125,9 +125,9 @@ Partial Public Class ClsReport2
             ds = Nothing
             clschk = Nothing
         Catch ex As Exception
-            ' Any other failure is wrapped by VSTLError with the method and module names and
+            ' Any other failure is wrapped by LANVOVEXError with the method and module names and
             ' rethrown.
-            Throw VSTLError(ex, "getmaillist", g_modName, True)
+            Throw LANVOVEXError(ex, "getmaillist", g_modName, True)
         End Try
     End Function
 
@@ -488,7 +488,7 @@ Partial Public Class ClsReport2
             ds = Nothing
             clschk = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSecurityLoan", g_modName, True)
+            Throw LANVOVEXError(ex, "GetSecurityLoan", g_modName, True)
         End Try
     End Function
 

@@ -1152,9 +1152,9 @@ Partial Public Class ClsReport2
             mOpendepList = Nothing
             myExReport = Nothing
         Catch ex As Exception
-            ' Exceptions that escape the inner handlers are wrapped by VSTLError with this
+            ' Exceptions that escape the inner handlers are wrapped by LANVOVEXError with this
             ' method's name and module, then rethrown. The caller gets no document on that path.
-            Throw VSTLError(ex, "GetTdExceptionalReport", g_modName)
+            Throw LANVOVEXError(ex, "GetTdExceptionalReport", g_modName)
         End Try
 ' All early exits land here. rptDoc is still Nothing on these paths, except for codes 2, 11 and
 ' 12, which arrive with the document their builder returned.

@@ -367,7 +367,7 @@ Partial Public Class ClsReport2
             GetRecoveryNPABal = CallReport.m_Report
         Catch ex As Exception
             ' All failures surface wrapped with this method name and module.
-            Throw VSTLError(ex, "GetRecoveryNPABal", g_modName, True)
+            Throw LANVOVEXError(ex, "GetRecoveryNPABal", g_modName, True)
         Finally
             ' This runs on every exit, including the no-data return and exceptions. TableName is
             ' blank only if the failure came before it was set.

@@ -431,8 +431,8 @@ Partial Public Class ClsReport2
                 Return mRepObj.m_Report
             End If
         Catch ex As Exception
-            ' Errors are rethrown through VSTLError with this method and module name.
-            Throw VSTLError(ex, "GetTrnTallyRep", g_modName, True)
+            ' Errors are rethrown through LANVOVEXError with this method and module name.
+            Throw LANVOVEXError(ex, "GetTrnTallyRep", g_modName, True)
         Finally
             If Not IsNothing(rsTrnTrial) Then
                 rsTrnTrial.Clear()

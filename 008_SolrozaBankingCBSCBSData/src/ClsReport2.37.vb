@@ -116,7 +116,7 @@ Partial Public Class ClsReport2
 
         Catch ex As Exception
             ' The Finally block still runs before the wrapped error reaches the caller.
-            Throw VSTLError(ex, "GetChequeBookIssue", g_modName, True)
+            Throw LANVOVEXError(ex, "GetChequeBookIssue", g_modName, True)
         Finally
             ' Finally runs on every exit, including the early Exit Function paths. A report is
             ' released only when blndata is False, so once a report is returned the caller owns it
@@ -202,7 +202,7 @@ Partial Public Class ClsReport2
             ' This exit means CleanUp is reached only through the GoTo above.
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTdNotice", g_modName, True)
+            Throw LANVOVEXError(ex, "GetTdNotice", g_modName, True)
         Finally
             ' This clears only the local reference. The returned report stays alive through the
             ' caller.
@@ -266,7 +266,7 @@ CleanUp:
 
                 objCallReports.m_Report.Database.Tables(0).SetDataSource(dtSource)
                 ' These label writes are not guarded. A missing text object raises an error that
-                ' is wrapped by VSTLError, and no report is returned.
+                ' is wrapped by LANVOVEXError, and no report is returned.
                 DirectCast(objCallReports.m_Report.ReportDefinition.Sections(1).ReportObjects("Text20"), TextObject).Text = gStrRepHeader
                 DirectCast(objCallReports.m_Report.ReportDefinition.Sections(1).ReportObjects("text2"), TextObject).Text = "Lien noted/cancell for the date " & mExpDate.ToString("dd/MM/yyyy")
                 DirectCast(objCallReports.m_Report.ReportDefinition.Sections(1).ReportObjects("text7"), TextObject).Text = "System Date : " & Today.ToString("dd/MM/yyyy") & " Time : " & TimeOfDay.ToString("hh:mm:ss")
@@ -278,7 +278,7 @@ CleanUp:
             dtSource = Nothing
             objCallReports = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTdLien", g_modName, True)
+            Throw LANVOVEXError(ex, "GetTdLien", g_modName, True)
         End Try
     End Function
 #End Region

@@ -544,7 +544,7 @@ Partial Public Class ClsReport2
                 End If
 
                 ' This line is outside a Try. A template without AuditOption raises an error,
-                ' which is rethrown through VSTLError.
+                ' which is rethrown through LANVOVEXError.
                 CType(objRpt.m_Report.ReportDefinition.Sections(1).ReportObjects("AuditOption"), TextObject).Text = "Starting A/c " & mSacno & " to " & mEacno & "  Starting Record no from " & mSTrnNO & " To " & mETrnNO & mStrTerminalno & " " & mAuditOption
                 ' Summary templates skip the page header toggle.
                 If mblnSummary = True Then GoTo GetAuditTrialNewSkip
@@ -575,7 +575,7 @@ GetAuditTrialNewSkip:
             blnDataChk = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAuditTrialNew", g_modName, True)
+            Throw LANVOVEXError(ex, "GetAuditTrialNew", g_modName, True)
         Finally
             ' This runs on every exit, including Exit Function and jumps to GetAuditTrialNewExit.
             If IsNothing(DtTableT) = False Then

@@ -103,7 +103,7 @@ ExitTag:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "getAgentFDSummaryReport", g_modName, True)
+            Throw LANVOVEXError(ex, "getAgentFDSummaryReport", g_modName, True)
         End Try
 
     End Function
@@ -305,7 +305,7 @@ ExitTag3:
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetInternetTranIDWiseRep", g_modName, True)
+            Throw LANVOVEXError(ex, "GetInternetTranIDWiseRep", g_modName, True)
         End Try
 
     End Function
@@ -482,7 +482,7 @@ ExitReport:
             vTbl = Nothing
             vRep = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLoanInterestRegister", g_modName, True)
+            Throw LANVOVEXError(ex, "GetLoanInterestRegister", g_modName, True)
         End Try
     End Function
 

@@ -106,7 +106,7 @@ Partial Public Class ClsReport2
             blnData = True
             Return modRepairs.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetClassificationRep", g_modName, True)
+            Throw LANVOVEXError(ex, "GetClassificationRep", g_modName, True)
         End Try
 
     End Function
@@ -328,7 +328,7 @@ Partial Public Class ClsReport2
                     modRepairs.m_Report.Database.Tables(0).SetDataSource(rsRepData)
 
                     ' These header settings are not wrapped in a Try, so a missing text object
-                    ' raises through VSTLError.
+                    ' raises through LANVOVEXError.
                     CType(modRepairs.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtBank"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gStrRepHeader
                     CType(modRepairs.m_Report.ReportDefinition.Areas("PageFooterArea1").Sections(0).ReportObjects("txtSystemDate"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "System Date : " & Today.ToString("dd/MM/yyyy") & " Time : " & TimeOfDay.ToString("HH:mm")
                     CType(modRepairs.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtuserid"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "User Id : " & userid & "/" & terminalid
@@ -343,7 +343,7 @@ Partial Public Class ClsReport2
             blndata = True
             Return modRepairs.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBondMaturityReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GetBondMaturityReport", g_modName, True)
         Finally
             ' Runs on success, on error and on an empty result, so the temporary table never
             ' outlives the call. mTmpTable is Nothing outside mode 3, and VB compares Nothing as

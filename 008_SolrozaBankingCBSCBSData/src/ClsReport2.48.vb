@@ -138,7 +138,7 @@ Partial Public Class ClsReport2
             blnData = True
             Return oCallReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRateWiseAdvanceandLoan", g_modName, True)
+            Throw LANVOVEXError(ex, "GetRateWiseAdvanceandLoan", g_modName, True)
         Finally
             mSB = Nothing
             mSBSummary = Nothing
@@ -214,7 +214,7 @@ Optional ByVal intBaseType As Int16 = 0) As DataTable
             End If
             mdt = OpenDataTable(mSQL, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRTGSBankList", g_modName, True)
+            Throw LANVOVEXError(ex, "GetRTGSBankList", g_modName, True)
         End Try
 
         Return mdt

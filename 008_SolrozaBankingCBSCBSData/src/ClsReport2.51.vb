@@ -164,7 +164,7 @@ Partial Public Class ClsReport2
             Return GetReport.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListOfAdvanceNPAOverDraftReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GetListOfAdvanceNPAOverDraftReport", g_modName, True)
 
         Finally
 
@@ -328,7 +328,7 @@ Partial Public Class ClsReport2
             GetListAcAboveOneLac = GetReport.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListAcAboveOneLac", g_modName, True)
+            Throw LANVOVEXError(ex, "GetListAcAboveOneLac", g_modName, True)
         Finally
             ' The Oracle work table is a permanent table, so it is dropped here. SQL Server work
             ' tables carry the # prefix and are not dropped here.

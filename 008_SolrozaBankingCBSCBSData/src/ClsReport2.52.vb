@@ -72,8 +72,8 @@ Partial Public Class ClsReport2
             Return objReport.m_Report
 
         Catch ex As Exception
-            ' Errors are rethrown through VSTLError with the function name and g_modName.
-            Throw VSTLError(ex, "GetInformationOfAdvanceSummary", g_modName, True)
+            ' Errors are rethrown through LANVOVEXError with the function name and g_modName.
+            Throw LANVOVEXError(ex, "GetInformationOfAdvanceSummary", g_modName, True)
         End Try
 
     End Function
@@ -114,7 +114,7 @@ Partial Public Class ClsReport2
             Return objReport.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListOfAccountOpenWithOutSurety", g_modName, True)
+            Throw LANVOVEXError(ex, "GetListOfAccountOpenWithOutSurety", g_modName, True)
         End Try
 
     End Function
@@ -333,7 +333,7 @@ Partial Public Class ClsReport2
             Return (objReport.m_Report)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLCRegister", g_modName, True)
+            Throw LANVOVEXError(ex, "GetLCRegister", g_modName, True)
         End Try
 
     End Function

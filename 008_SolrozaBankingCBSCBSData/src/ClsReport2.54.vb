@@ -120,7 +120,7 @@ Partial Public Class ClsReport2
             Next I
         Catch ex As Exception
             ' Rethrows with the method and module name attached.
-            Throw VSTLError(ex, "MakeRowHead", g_modName, True)
+            Throw LANVOVEXError(ex, "MakeRowHead", g_modName, True)
         End Try
     End Sub
 

@@ -87,7 +87,7 @@ Partial Public Class ClsReport2
             Return objRep.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPreiodWiseTDAmt", g_modName, True)
+            Throw LANVOVEXError(ex, "GetPreiodWiseTDAmt", g_modName, True)
         End Try
     End Function
     Public Function GetOtherBankDDPaidRegister(ByRef blnData As Boolean, ByVal macno As Long, ByVal ddPaidFromDate As Date, _
@@ -152,7 +152,7 @@ Partial Public Class ClsReport2
             GetOtherBankDDPaidRegister = objReport.m_Report
             blnData = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOtherBankDDPaidRegister", g_modName, True)
+            Throw LANVOVEXError(ex, "GetOtherBankDDPaidRegister", g_modName, True)
         End Try
     End Function
 
@@ -216,7 +216,7 @@ Partial Public Class ClsReport2
             Return objRep.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLoanCloseNextMonth", g_modName, True)
+            Throw LANVOVEXError(ex, "GetLoanCloseNextMonth", g_modName, True)
         End Try
     End Function
 

@@ -159,7 +159,7 @@ Partial Public Class ClsReport2
             blnData = True
             Return objResRpt.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSocietyWiseOverDueReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GetSocietyWiseOverDueReport", g_modName, True)
         Finally
             ssql = Nothing
         End Try
@@ -229,7 +229,7 @@ Partial Public Class ClsReport2
             Return OpenDataTable(strSql, "", True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "getDenomination", g_modName, True)
+            Throw LANVOVEXError(ex, "getDenomination", g_modName, True)
         End Try
 
 
@@ -307,7 +307,7 @@ Partial Public Class ClsReport2
             blnData = True
             Return objResRpt.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSocietyWiseOverDueReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GetSocietyWiseOverDueReport", g_modName, True)
         End Try
     End Function
 

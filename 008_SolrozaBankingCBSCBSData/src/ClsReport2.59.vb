@@ -131,7 +131,7 @@ Partial Public Class ClsReport2
             blnData = True
             Return myReports.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetIntrestRegister", g_modName, True)
+            Throw LANVOVEXError(ex, "GetIntrestRegister", g_modName, True)
         End Try
     End Function 'GetIntrestRegister
 
@@ -199,7 +199,7 @@ Partial Public Class ClsReport2
             blnData = True
             Return myReports.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDistrictMemberResList", g_modName, True)
+            Throw LANVOVEXError(ex, "GetDistrictMemberResList", g_modName, True)
         End Try
     End Function
     ''' <summary>
@@ -244,7 +244,7 @@ Partial Public Class ClsReport2
             Return rsTemp
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForDividendAndSociety", g_modName, True)
+            Throw LANVOVEXError(ex, "GetRecordForDividendAndSociety", g_modName, True)
         Finally
             rsTemp = Nothing
         End Try

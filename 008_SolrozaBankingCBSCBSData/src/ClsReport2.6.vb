@@ -220,8 +220,8 @@ BLNNODATA:
                 blnData = False
             End If
         Catch ex As Exception
-            ' Any failure leaves through VSTLError, tagged with this method name and g_modName.
-            Throw VSTLError(ex, "GetDDCancelRegister", g_modName, True)
+            ' Any failure leaves through LANVOVEXError, tagged with this method name and g_modName.
+            Throw LANVOVEXError(ex, "GetDDCancelRegister", g_modName, True)
         End Try
     End Function
 
@@ -403,7 +403,7 @@ BLNNODATA:
                 blnData = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDDDuplicateRegister", g_modName, True)
+            Throw LANVOVEXError(ex, "GetDDDuplicateRegister", g_modName, True)
         End Try
     End Function
 

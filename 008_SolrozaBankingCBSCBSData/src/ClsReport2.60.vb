@@ -195,7 +195,7 @@ Partial Public Class ClsReport2
             dtableReportData = OpenDataTable(sql.ToString, "", True)
             Return dtableReportData
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForDividendAndSocietyPRTRecord", g_modName, True)
+            Throw LANVOVEXError(ex, "GetRecordForDividendAndSocietyPRTRecord", g_modName, True)
 
         Finally
             ' Return has already taken the table reference, so clearing the local variable here
@@ -220,7 +220,7 @@ Partial Public Class ClsReport2
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckVoucherForDividend", g_modName, True)
+            Throw LANVOVEXError(ex, "CheckVoucherForDividend", g_modName, True)
         Finally
             dtbData = Nothing
         End Try
@@ -286,7 +286,7 @@ Partial Public Class ClsReport2
             dtGetLocker = OpenDataTable(strSQL, "GetLockerView", True)
             Return dtGetLocker
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLockerView", g_modName, True)
+            Throw LANVOVEXError(ex, "GetLockerView", g_modName, True)
         End Try
     End Function
 

@@ -106,8 +106,8 @@ Partial Public Class ClsReport2
             GetHeavyLoanRegister = clsRep.m_Report
             Exit Function
         Catch ex As Exception
-            ' Every error is rethrown through VSTLError with the method and module names.
-            Throw VSTLError(ex, "GetHeavyLoanRegister", g_modName, True)
+            ' Every error is rethrown through LANVOVEXError with the method and module names.
+            Throw LANVOVEXError(ex, "GetHeavyLoanRegister", g_modName, True)
         Finally
             ' The Finally block runs on the early Exit Function as well.
             SQS = Nothing
@@ -309,7 +309,7 @@ Partial Public Class ClsReport2
             GetLoanMaturityRegister = clsRep.m_Report
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLoanMaturityRegister", g_modName, True)
+            Throw LANVOVEXError(ex, "GetLoanMaturityRegister", g_modName, True)
         Finally
             SQS = Nothing
             If Not IsNothing(rsTemp) Then

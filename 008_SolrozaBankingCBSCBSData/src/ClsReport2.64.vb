@@ -117,7 +117,7 @@ Partial Public Class ClsReport2
             blnData = True
             Return obj.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLoanOverDueInstallmentRegister", g_modName, True)
+            Throw LANVOVEXError(ex, "GetLoanOverDueInstallmentRegister", g_modName, True)
         Finally
             sbSQL = Nothing
             If Not IsNothing(mDataTable) Then
@@ -189,7 +189,7 @@ Partial Public Class ClsReport2
             blnData = True
             Return obj.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFDIntPayableReg", g_modName, True)
+            Throw LANVOVEXError(ex, "GetFDIntPayableReg", g_modName, True)
         Finally
             sbSQL = Nothing
             If Not IsNothing(mDataTable) Then
@@ -367,7 +367,7 @@ Partial Public Class ClsReport2
             blnData = True
             GetInterestRecoveryReport = obj.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetInterestRecoveryReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GetInterestRecoveryReport", g_modName, True)
         Finally
             sSQL = Nothing
             If Not IsNothing(mDataTable) Then

@@ -100,7 +100,7 @@ Partial Public Class ClsReport2 : Inherits clsCommon
             End If
             blnData = True : GetIntRateWiseRegister = rptObj.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetIntRateWiseRegister", g_modName, True)
+            Throw LANVOVEXError(ex, "GetIntRateWiseRegister", g_modName, True)
         Finally
             mSql = Nothing : mDt = Nothing
         End Try
@@ -172,7 +172,7 @@ Partial Public Class ClsReport2 : Inherits clsCommon
             blnData = True : GetODInterestRegister = rptObj.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetODInterestRegister", g_modName, True)
+            Throw LANVOVEXError(ex, "GetODInterestRegister", g_modName, True)
         Finally
             mSql = Nothing : mDt = Nothing
         End Try
@@ -256,7 +256,7 @@ Partial Public Class ClsReport2 : Inherits clsCommon
             blndata = True : Return rptObj.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetACSSTransactionReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GetACSSTransactionReport", g_modName, True)
         Finally
             mDt = Nothing
             rptObj = Nothing
@@ -303,7 +303,7 @@ Partial Public Class ClsReport2 : Inherits clsCommon
             blndata = True : Return rptObj.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetChangeHistoryReportForDayend", g_modName, True)
+            Throw LANVOVEXError(ex, "GetChangeHistoryReportForDayend", g_modName, True)
         Finally
             mDt = Nothing
             rptObj = Nothing

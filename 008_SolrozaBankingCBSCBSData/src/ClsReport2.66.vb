@@ -286,7 +286,7 @@ Partial Public Class ClsReport2
             Return rptReg.m_Report
         Catch ex As Exception
             ' The wrapped error is rethrown. Finally still drops the work tables.
-            Throw VSTLError(ex, ProcName, g_modName, True)
+            Throw LANVOVEXError(ex, ProcName, g_modName, True)
         Finally
             DropTableExist(tmpDepBrWise, True)
             DropTableExist(BalanceTemp, True)

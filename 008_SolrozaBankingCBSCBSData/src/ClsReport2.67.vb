@@ -990,7 +990,7 @@ Partial Public Class ClsReport2
         Catch ex As Exception
             ' Any failure is rethrown wrapped with this method's name, so no partial report is
             ' returned.
-            Throw VSTLError(ex, "GetSinglePartyStatmentForStaff", g_modName, True)
+            Throw LANVOVEXError(ex, "GetSinglePartyStatmentForStaff", g_modName, True)
         Finally
             ' The working tables are cleared and disposed on both success and failure.
             If dtAcMaster IsNot Nothing Then

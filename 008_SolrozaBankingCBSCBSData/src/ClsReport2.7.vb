@@ -195,7 +195,7 @@ ExitData:
             End If
             Exit Function
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetDDDuplicateRegister", g_modName, True))
+            Throw (LANVOVEXError(ex, "GetDDDuplicateRegister", g_modName, True))
         End Try
     End Function
 

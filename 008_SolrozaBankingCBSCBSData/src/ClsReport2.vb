@@ -158,8 +158,8 @@ Partial Public Class ClsReport2
             GetAdvanceChequeList = Nothing
             Exit Function
         Catch ex As Exception
-            ' Errors are rethrown through VSTLError, tagged with the method name and g_modName.
-            Throw VSTLError(ex, "GetAdvanceChequeList", g_modName, True)
+            ' Errors are rethrown through LANVOVEXError, tagged with the method name and g_modName.
+            Throw LANVOVEXError(ex, "GetAdvanceChequeList", g_modName, True)
         End Try
     End Function
 
@@ -214,7 +214,7 @@ Partial Public Class ClsReport2
             GetHajTransactionList = Nothing
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetHajTransactionList", g_modName, True)
+            Throw LANVOVEXError(ex, "GetHajTransactionList", g_modName, True)
         End Try
     End Function
 
@@ -276,7 +276,7 @@ Partial Public Class ClsReport2
             GetBidderSelectionList = Nothing
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBidderSelectionList", g_modName, True)
+            Throw LANVOVEXError(ex, "GetBidderSelectionList", g_modName, True)
         End Try
     End Function
 
@@ -338,7 +338,7 @@ Partial Public Class ClsReport2
             GetBidderSelectionAfterCuttOfRateList = Nothing
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBidderSelectionAfterCuttOfRateList", g_modName, True)
+            Throw LANVOVEXError(ex, "GetBidderSelectionAfterCuttOfRateList", g_modName, True)
         End Try
     End Function
 End Class

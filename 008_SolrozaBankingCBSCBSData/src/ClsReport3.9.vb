@@ -176,7 +176,7 @@ Partial Public Class clsReport3
         Catch ex As Exception
             ' Only exceptions reach here. They are wrapped with the method and class name, then
             ' rethrown, so the caller gets an exception rather than False.
-            Throw VSTLError(ex, "BillSumm", "ClsReport3", True)
+            Throw LANVOVEXError(ex, "BillSumm", "ClsReport3", True)
         End Try
 ' Reached only by the GoTo when a data row could not be appended. BillSumm keeps the False set at
 ' the start.

@@ -81,7 +81,7 @@ Partial Public Class clsReport5
             End If
             DtServiceTaxOther = dt
         Catch Exp As Exception
-            Throw VSTLError(Exp, "GetServiceTaxOther", g_modName, True)
+            Throw LANVOVEXError(Exp, "GetServiceTaxOther", g_modName, True)
         End Try
         Return DtServiceTaxOther
     End Function
@@ -93,7 +93,7 @@ Partial Public Class clsReport5
             dt.TableName = mTmpTable
             UpdateDatatableForStaxOther = UpdateDataTableOpenConn(dt)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateDatatableForStaxOther", g_modName, True)
+            Throw LANVOVEXError(ex, "UpdateDatatableForStaxOther", g_modName, True)
         End Try
     End Function
 
@@ -202,7 +202,7 @@ Partial Public Class clsReport5
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCreditBalanceInLoanAndAdvance", g_modName, True)
+            Throw LANVOVEXError(ex, "GetCreditBalanceInLoanAndAdvance", g_modName, True)
         End Try
     End Function
 
@@ -290,7 +290,7 @@ Partial Public Class clsReport5
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcWithChequebookandinterbranch", g_modName, True)
+            Throw LANVOVEXError(ex, "GetAcWithChequebookandinterbranch", g_modName, True)
 
         Finally
             dtRecord = Nothing
@@ -336,7 +336,7 @@ Partial Public Class clsReport5
                 ObjRepFile.m_Report.Database.Tables(0).SetDataSource(DTRecord)
 
                 ' This header assignment has no inner Try, so a missing text object ends in
-                ' VSTLError.
+                ' LANVOVEXError.
                 CType(ObjRepFile.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects.Item("tBoxBankTitle"), TextObject).Text = gStrRepHeader
 
                 CType(ObjRepFile.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects.Item("tBoxReportTitle"), TextObject).Text = "GL/PL BANK WISE BALANCE FROM " & mFromDate.ToString("dd/MM/yyyy") & " TO " & mToDate.ToString("dd/MM/yyyy")
@@ -346,7 +346,7 @@ Partial Public Class clsReport5
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetGLPLBankWiseBalance", g_modName, True)
+            Throw LANVOVEXError(ex, "GetGLPLBankWiseBalance", g_modName, True)
         End Try
     End Function
 

@@ -149,7 +149,7 @@ Partial Public Class ClsReportBr1
             getCustomerGrpWise = m_Report.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "getCustomerGrpWise", g_modName, True)
+            Throw LANVOVEXError(ex, "getCustomerGrpWise", g_modName, True)
         Finally
             ' The document is closed and disposed only when no report is handed back. On success
             ' the caller owns it and must close it.
@@ -277,7 +277,7 @@ Partial Public Class ClsReportBr1
             getBrTDSSummary = m_Report.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, PROC_NAME, g_modName, True)
+            Throw LANVOVEXError(ex, PROC_NAME, g_modName, True)
         Finally
             If objTDS Is Nothing = False Then
                 objTDS = Nothing
@@ -411,7 +411,7 @@ Partial Public Class ClsReportBr1
             GetChqStockRegister = m_Report.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, PROC_NAME, g_modName, True)
+            Throw LANVOVEXError(ex, PROC_NAME, g_modName, True)
         Finally
             If objCBS Is Nothing = False Then
                 objCBS = Nothing
@@ -497,7 +497,7 @@ Partial Public Class ClsReportBr1
             getDespatchToCust = m_Report.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, PROC_NAME, g_modName, True)
+            Throw LANVOVEXError(ex, PROC_NAME, g_modName, True)
         Finally
             If objcbs Is Nothing = False Then
                 objcbs = Nothing
@@ -566,7 +566,7 @@ Partial Public Class ClsReportBr1
             getBrOtherPayReg = m_Report.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, PROC_NAME, g_modName, True)
+            Throw LANVOVEXError(ex, PROC_NAME, g_modName, True)
         Finally
             If objcbs Is Nothing = False Then
                 objcbs = Nothing
@@ -625,7 +625,7 @@ Partial Public Class ClsReportBr1
             getSupplierReg = m_Report.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, PROC_NAME, g_modName, True)
+            Throw LANVOVEXError(ex, PROC_NAME, g_modName, True)
         Finally
             If objcbs Is Nothing = False Then
                 objcbs = Nothing

@@ -7,7 +7,7 @@ Imports System.Transactions
 
 Imports System.Data.OracleClient
 
-Imports Solroza.Banking.CBS.Functions.LicFunctions.basGen
+Imports Solroza.Banking.CBS.CBSData.basGen
 Imports System.Drawing.Printing
 Imports System.Data.SqlClient
 Imports LanvovexCKBarcode128

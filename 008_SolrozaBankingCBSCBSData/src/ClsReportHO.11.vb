@@ -312,7 +312,7 @@ Partial Public Class ClsReportHO
         Catch ex As Exception
             ' Errors are rethrown wrapped with the method name and g_modName. Header-text
             ' errors never reach here, because they are caught above.
-            Throw VSTLError(ex, "ShowBankParameter", g_modName, True)
+            Throw LANVOVEXError(ex, "ShowBankParameter", g_modName, True)
         Finally
             ' This runs on every exit, including both Return Nothing paths and the rethrow.
             If Not dtlist Is Nothing Then

@@ -6,7 +6,7 @@ Partial Public Class ClsReportHO
 
     ''' <summary>
     ''' Appends the report lines for one savings product to rs through StringToRs, in print order.
-    ''' Any exception is rethrown through VSTLError, so the function either returns True or throws;
+    ''' Any exception is rethrown through LANVOVEXError, so the function either returns True or throws;
     ''' it never returns False.
     ''' </summary>
     Public Function getSaving(ByRef rsPara As DataRow, ByRef rs As DataTable) As Boolean
@@ -213,7 +213,7 @@ Partial Public Class ClsReportHO
             getSaving = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "getSaving", g_modName, True)
+            Throw LANVOVEXError(ex, "getSaving", g_modName, True)
         End Try
     End Function
 End Class

@@ -37,7 +37,7 @@ Partial Public Class ClsReportHO
 
             getGLPL = True
         Catch ex As Exception
-            Throw VSTLError(ex, "getGLPL", g_modName, True)
+            Throw LANVOVEXError(ex, "getGLPL", g_modName, True)
         End Try
     End Function
 
@@ -163,7 +163,7 @@ CloseLine:
             ' @001 Added End
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ShowRemit", g_modName, True)
+            Throw LANVOVEXError(ex, "ShowRemit", g_modName, True)
         Finally
             If Not dtReport Is Nothing Then
                 dtReport.Clear()

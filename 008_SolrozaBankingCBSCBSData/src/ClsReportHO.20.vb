@@ -66,7 +66,7 @@ Partial Public Class ClsReportHO
 
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "ShowStRetReason", g_modName, True)
+            Throw LANVOVEXError(ex, "ShowStRetReason", g_modName, True)
         Finally
 
             If Not DtCode Is Nothing Then
@@ -174,7 +174,7 @@ Partial Public Class ClsReportHO
             Return CallRep.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetReportRS", g_modName, True)
+            Throw LANVOVEXError(ex, "GetReportRS", g_modName, True)
         Finally
         End Try
     End Function
@@ -311,7 +311,7 @@ Partial Public Class ClsReportHO
             Return CallRep.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetInterestStmt", g_modName, True)
+            Throw LANVOVEXError(ex, "GetInterestStmt", g_modName, True)
         Finally
             If Not Dt Is Nothing Then
                 Dt.Clear()
@@ -384,7 +384,7 @@ Partial Public Class ClsReportHO
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ShowZone", g_modName, True)
+            Throw LANVOVEXError(ex, "ShowZone", g_modName, True)
         Finally
             If Not DtCode Is Nothing Then
                 DtCode.Clear()

@@ -126,7 +126,7 @@ Partial Public Class ClsReportHO
             End If
             objControlPara = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "ShowBillBank", g_modName, True)
+            Throw LANVOVEXError(ex, "ShowBillBank", g_modName, True)
         Finally
             If Not dt Is Nothing Then
                 dt.Clear()
@@ -222,7 +222,7 @@ Partial Public Class ClsReportHO
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ShowGovtHead", g_modName, True)
+            Throw LANVOVEXError(ex, "ShowGovtHead", g_modName, True)
         Finally
             If Not dt Is Nothing Then
                 dt.Clear()
@@ -344,7 +344,7 @@ Partial Public Class ClsReportHO
                 Return Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "ShowGovtSubHead", g_modName, True)
+            Throw LANVOVEXError(ex, "ShowGovtSubHead", g_modName, True)
         Finally
             If Not dt Is Nothing Then
                 dt.Clear()
@@ -439,7 +439,7 @@ Partial Public Class ClsReportHO
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ShowUtlSrv", g_modName, True)
+            Throw LANVOVEXError(ex, "ShowUtlSrv", g_modName, True)
         Finally
             If Not dt Is Nothing Then
                 dt.Clear()

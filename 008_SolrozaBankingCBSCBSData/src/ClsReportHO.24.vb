@@ -58,7 +58,7 @@ Partial Public Class ClsReportHO
             Return rptRate.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ShowFLDSQI", g_modName, True)
+            Throw LANVOVEXError(ex, "ShowFLDSQI", g_modName, True)
         Finally
             If rsControlTable IsNot Nothing Then
                 rsControlTable.Clear()
@@ -128,7 +128,7 @@ Partial Public Class ClsReportHO
             Return rptRate.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ShowITRate", g_modName, True)
+            Throw LANVOVEXError(ex, "ShowITRate", g_modName, True)
         Finally
             If rsControlTable IsNot Nothing Then
                 rsControlTable.Clear()
@@ -205,7 +205,7 @@ Partial Public Class ClsReportHO
             Return rptRate.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ShowTDRate", g_modName, True)
+            Throw LANVOVEXError(ex, "ShowTDRate", g_modName, True)
         Finally
             If rsControlTable IsNot Nothing Then
                 rsControlTable.Clear()
@@ -279,7 +279,7 @@ Partial Public Class ClsReportHO
             Return rptRate.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ShowCrPattern", g_modName, True)
+            Throw LANVOVEXError(ex, "ShowCrPattern", g_modName, True)
         Finally
             If rsControlTable IsNot Nothing Then
                 rsControlTable.Clear()
@@ -348,7 +348,7 @@ Partial Public Class ClsReportHO
             Return rptRate.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ShowTax", g_modName, True)
+            Throw LANVOVEXError(ex, "ShowTax", g_modName, True)
         Finally
             If rsControlTable IsNot Nothing Then
                 rsControlTable.Clear()
@@ -451,7 +451,7 @@ Partial Public Class ClsReportHO
             Return rptRate.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ShowVatPat", g_modName, True)
+            Throw LANVOVEXError(ex, "ShowVatPat", g_modName, True)
         Finally
             If rsControlTable IsNot Nothing Then
                 rsControlTable.Clear()
@@ -504,7 +504,7 @@ Partial Public Class ClsReportHO
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetHOCashPossOfBrnch", g_modName, True)
+            Throw LANVOVEXError(ex, "GetHOCashPossOfBrnch", g_modName, True)
         Finally
             If rsTmp Is Nothing = False Then
                 rsTmp.Clear()

@@ -31,7 +31,7 @@ Partial Public Class ClsReportHO
             Mint.EndAcno = EndAcno
             Mint.RepDate = RepDate
             ' CShort throws OverflowException for values beyond the Short range. That exception is
-            ' rethrown through VSTLError.
+            ' rethrown through LANVOVEXError.
             Mint.StartAcType = CShort(pStAcType)
             Mint.EndAcType = CShort(pEnActype)
             Dim strRepTitle As String
@@ -114,7 +114,7 @@ Partial Public Class ClsReportHO
             End If
             Return mRpt.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetInterestReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GetInterestReport", g_modName, True)
         Finally
             ' Runs on every exit, including the early Return Nothing paths.
             If rs Is Nothing = False Then
@@ -172,7 +172,7 @@ Partial Public Class ClsReportHO
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetForwardInterest", g_modName, True)
+            Throw LANVOVEXError(ex, "GetForwardInterest", g_modName, True)
         Finally
             Mint = Nothing
         End Try
@@ -237,7 +237,7 @@ Partial Public Class ClsReportHO
 
             Return mRpt.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBrGLPLHOGLPL", g_modName, True)
+            Throw LANVOVEXError(ex, "GetBrGLPLHOGLPL", g_modName, True)
         Finally
             If mrs Is Nothing = False Then
                 mrs.Clear()
@@ -300,7 +300,7 @@ Partial Public Class ClsReportHO
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCrPattern", g_modName, True)
+            Throw LANVOVEXError(ex, "GetCrPattern", g_modName, True)
         Finally
             If rs Is Nothing = False Then
                 rs.Clear()
@@ -348,7 +348,7 @@ Partial Public Class ClsReportHO
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "getIntRegister", g_modName, True)
+            Throw LANVOVEXError(ex, "getIntRegister", g_modName, True)
         Finally
             mRpt = Nothing
             If rs Is Nothing = False Then
@@ -387,7 +387,7 @@ Partial Public Class ClsReportHO
                 Return mRpt.m_Report
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetProductWiseSumm", g_modName, True)
+            Throw LANVOVEXError(ex, "GetProductWiseSumm", g_modName, True)
         Finally
             If rs Is Nothing = False Then
                 rs.Clear()
@@ -460,7 +460,7 @@ Partial Public Class ClsReportHO
                 Return mRpt.m_Report
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetProductWiseSumm", g_modName, True)
+            Throw LANVOVEXError(ex, "GetProductWiseSumm", g_modName, True)
         Finally
             If rs Is Nothing = False Then
                 rs.Clear()
@@ -500,7 +500,7 @@ Partial Public Class ClsReportHO
                 Return mRpt.m_Report
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetProductWiseSumm", g_modName, True)
+            Throw LANVOVEXError(ex, "GetProductWiseSumm", g_modName, True)
         Finally
             If rs Is Nothing = False Then
                 rs.Clear()
@@ -541,7 +541,7 @@ Partial Public Class ClsReportHO
                 Return mRpt.m_Report
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCashflowForeCastDayWise", g_modName, True)
+            Throw LANVOVEXError(ex, "GetCashflowForeCastDayWise", g_modName, True)
         Finally
             If rs Is Nothing = False Then
                 rs.Clear()
@@ -597,7 +597,7 @@ Partial Public Class ClsReportHO
                 Return mRpt.m_Report
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAgentCoommissionCal", g_modName, True)
+            Throw LANVOVEXError(ex, "GetAgentCoommissionCal", g_modName, True)
         Finally
             If rs Is Nothing = False Then
                 rs.Clear()

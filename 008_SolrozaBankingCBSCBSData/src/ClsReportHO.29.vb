@@ -103,7 +103,7 @@ Partial Public Class ClsReportHO
 
             Return bankDt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetShaheenRep", g_modName, True)
+            Throw LANVOVEXError(ex, "GetShaheenRep", g_modName, True)
         End Try
     End Function
     ''' <summary>
@@ -190,7 +190,7 @@ Partial Public Class ClsReportHO
             blndata = True
             Return objLCTRReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLCTRRep_SP", g_modName, True)
+            Throw LANVOVEXError(ex, "GetLCTRRep_SP", g_modName, True)
         Finally
             objLCTRReport = Nothing
             arParam = Nothing
@@ -288,7 +288,7 @@ Partial Public Class ClsReportHO
             blndata = True
             Return reportHO.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetStatementByEmailReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GetStatementByEmailReport", g_modName, True)
         Finally
             reportHO = Nothing
             If Not dt Is Nothing Then
@@ -353,7 +353,7 @@ Partial Public Class ClsReportHO
             Return rptClearing.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetHOClearingView", g_modName, True)
+            Throw LANVOVEXError(ex, "GetHOClearingView", g_modName, True)
         Finally
             If dtClearing IsNot Nothing Then
                 dtClearing.Clear()

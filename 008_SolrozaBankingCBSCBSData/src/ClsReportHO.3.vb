@@ -19,7 +19,7 @@ Partial Public Class ClsReportHO
 
     Private Shared Function SqlLiteralList(ByVal value As String, ByVal paramName As String) As String
         ' Nothing and any non-matching text throw ArgumentException naming the parameter. Callers
-        ' catch it and rethrow it through VSTLError, so a bad filter aborts the report instead of
+        ' catch it and rethrow it through LANVOVEXError, so a bad filter aborts the report instead of
         ' running a partial query.
         If value Is Nothing OrElse Not SqlLiteralListPattern.IsMatch(value) Then
             Throw New ArgumentException("Invalid value.", paramName)
@@ -136,9 +136,9 @@ Partial Public Class ClsReportHO
             getCustomerDocument = repClass.m_Report
 
         Catch ex As Exception
-            ' VSTLError receives the function name and g_modName so the error can be traced to
+            ' LANVOVEXError receives the function name and g_modName so the error can be traced to
             ' this report.
-            Throw VSTLError(ex, "getCustomerDocument", g_modName, True)
+            Throw LANVOVEXError(ex, "getCustomerDocument", g_modName, True)
         Finally
             ' The table is cleared and disposed on every exit path, including the early
             ' empty-result return.
@@ -209,7 +209,7 @@ Partial Public Class ClsReportHO
             getSeniorCitizenReg = repClass.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "getSeniorCitizenReg", g_modName, True)
+            Throw LANVOVEXError(ex, "getSeniorCitizenReg", g_modName, True)
         Finally
             If Not dtCustomerDocument Is Nothing Then
                 dtCustomerDocument.Clear()
@@ -264,7 +264,7 @@ Partial Public Class ClsReportHO
             GetForwardBookingReg = repClass.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetForwardBookingReg", g_modName, True)
+            Throw LANVOVEXError(ex, "GetForwardBookingReg", g_modName, True)
         Finally
             If Not dtCustomerDocument Is Nothing Then
                 dtCustomerDocument.Clear()
@@ -315,7 +315,7 @@ Partial Public Class ClsReportHO
             getOffLineLimitEntry = repClass.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "getOffLineLimitEntry", g_modName, True)
+            Throw LANVOVEXError(ex, "getOffLineLimitEntry", g_modName, True)
         Finally
             If Not dtCustomerDocument Is Nothing Then
                 dtCustomerDocument.Clear()
@@ -365,7 +365,7 @@ Partial Public Class ClsReportHO
             getClearingBanks = repClass.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "getClearingBanks", g_modName, True)
+            Throw LANVOVEXError(ex, "getClearingBanks", g_modName, True)
         Finally
             If Not dtCustomerDocument Is Nothing Then
                 dtCustomerDocument.Clear()
@@ -413,7 +413,7 @@ Partial Public Class ClsReportHO
             getClearingBranches = repClass.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "getClearingBranches", g_modName, True)
+            Throw LANVOVEXError(ex, "getClearingBranches", g_modName, True)
         Finally
             If Not dtCustomerDocument Is Nothing Then
                 dtCustomerDocument.Clear()
@@ -458,7 +458,7 @@ Partial Public Class ClsReportHO
             getClearingBanksHO = repClass.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "getClearingBanksHO", g_modName, True)
+            Throw LANVOVEXError(ex, "getClearingBanksHO", g_modName, True)
         Finally
             If Not dtCustomerDocument Is Nothing Then
                 dtCustomerDocument.Clear()

@@ -139,7 +139,7 @@ Partial Public Class ClsReportHO
             Return objRpt.m_Report
         Catch ex As Exception
             ' Errors are rethrown wrapped with the procedure and module names.
-            Throw VSTLError(ex, PROC_NAME, g_modName)
+            Throw LANVOVEXError(ex, PROC_NAME, g_modName)
         Finally
             If dtRecords IsNot Nothing Then
                 dtRecords.Clear()
@@ -224,7 +224,7 @@ Partial Public Class ClsReportHO
             blndata = True
             Return objRpt.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, PROC_NAME, g_modName)
+            Throw LANVOVEXError(ex, PROC_NAME, g_modName)
         Finally
             If dtRecords IsNot Nothing Then dtRecords.Clear() : dtRecords.Dispose() : dtRecords = Nothing
             If objRpt IsNot Nothing Then objRpt = Nothing
@@ -306,7 +306,7 @@ Partial Public Class ClsReportHO
             blndata = True
             Return objRpt.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, PROC_NAME, g_modName)
+            Throw LANVOVEXError(ex, PROC_NAME, g_modName)
         End Try
     End Function
 

@@ -16,7 +16,7 @@ Public Class dCashWithdrawalRequest
             End If
             Return OpenDataTable(strSQL, tablename, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
@@ -38,7 +38,7 @@ Public Class dCashWithdrawalRequest
             End If
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     Public Function GetAutoNo() As Integer
@@ -55,7 +55,7 @@ Public Class dCashWithdrawalRequest
             rs = OpenDataTable(Strsql, tablename, True)
             Return CInt(rs.Rows(0).Item("Auto"))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAutoNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAutoNo", gModuleName, True)
         End Try
     End Function
     Public Function GetList() As DataTable
@@ -66,7 +66,7 @@ Public Class dCashWithdrawalRequest
             strSQL = "select * from CashWithdrawalRequest where Status <> 9 order by auto "
             Return OpenDataTable(strSQL, tablename, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 End Class

@@ -18,7 +18,7 @@ Public Class dChargesReversal
             End If
             Return OpenDataTable(strSQL, tablename, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
@@ -40,7 +40,7 @@ Public Class dChargesReversal
             End If
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     Public Function GetAutoNo() As Integer
@@ -55,7 +55,7 @@ Public Class dChargesReversal
             rs = OpenDataTable(Strsql, tablename, True)
             Return CInt(rs.Rows(0).Item("Auto"))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAutoNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAutoNo", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -74,7 +74,7 @@ Public Class dChargesReversal
             rs = OpenDataTable(Strsql, tablename, True)
             Return CInt(rs.Rows(0).Item("Batchid"))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextBatchid", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNextBatchid", gModuleName, True)
         End Try
     End Function
     Public Function GetUnauthorisedList(ByVal mBranchCode As Integer) As DataTable
@@ -86,7 +86,7 @@ Public Class dChargesReversal
             strSQL = "select Batchid,TrnDate,count(*) as TotalAc, u.Alphacode,min(opr) as Opr  from ChargesReversal c,users u where  c.opr = u.code and isnull(c.authorised,0) = 0 and c.branchcode =  " & mBranchCode & " group by  Batchid,TrnDate,u.Alphacode "
             Return OpenDataTable(strSQL, tablename, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnauthorisedList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUnauthorisedList", gModuleName, True)
         End Try
     End Function
 End Class

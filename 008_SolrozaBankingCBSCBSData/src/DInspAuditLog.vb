@@ -19,7 +19,7 @@ Public Class dInspAuditLog
             End If
             Return OpenDataTable(strSQL, tablename, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
@@ -42,7 +42,7 @@ Public Class dInspAuditLog
             End If
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     Public Function GetAutoNo() As Integer
@@ -57,7 +57,7 @@ Public Class dInspAuditLog
             rs = OpenDataTable(Strsql, tablename, True)
             Return CInt(rs.Rows(0).Item("Auto"))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAutoNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAutoNo", gModuleName, True)
         End Try
     End Function
     Public Function GetList(ByVal mInspAuto As Integer, ByVal mOrderAsc As Boolean) As DataTable
@@ -72,7 +72,7 @@ Public Class dInspAuditLog
             End If
             Return OpenDataTable(strSQL, tablename, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 End Class

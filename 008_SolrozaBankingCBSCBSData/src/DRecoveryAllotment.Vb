@@ -15,7 +15,7 @@ Public Class dRecoveryAllotment
             End If
             Return OpenDataTable(strSQL, tablename, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
@@ -34,7 +34,7 @@ Public Class dRecoveryAllotment
             End If
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     Public Function GetAutoNo() As Integer
@@ -47,7 +47,7 @@ Public Class dRecoveryAllotment
             rs = OpenDataTable(Strsql, tablename, True)
             Return CInt(rs.Rows(0).Item("Auto"))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAutoNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAutoNo", gModuleName, True)
         End Try
     End Function
 End Class

@@ -33,7 +33,7 @@ Public Class dTodayStmtPrnAcs
             rs = OpenDataTable(sQuery, TableName, True)
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetStatmentDetails", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetStatmentDetails", gModuleName, True)
         End Try
     End Function
 
@@ -68,7 +68,7 @@ Public Class dTodayStmtPrnAcs
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "SetStatusMark", gModuleName, True)
+            Throw LANVOVEXError(ex, "SetStatusMark", gModuleName, True)
         End Try
     End Function
 End Class
@@ -107,7 +107,7 @@ Public Class dTokenMaster
             Return Rs
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
 
     End Function
@@ -116,7 +116,7 @@ Public Class dTokenMaster
         Try
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -130,7 +130,7 @@ Public Class dTokenMaster
             Rs = OpenDataTable(sQuery, TableName, True)
             Return Rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 
@@ -150,7 +150,7 @@ Public Class dTokenMaster
             Rs = Nothing
             Return CheckDuplicate
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckDuplicate", gModuleName, True)
+            Throw LANVOVEXError(ex, "CheckDuplicate", gModuleName, True)
         End Try
     End Function
 
@@ -160,7 +160,7 @@ Public Class dTokenMaster
 
         Try
             ' Tokens are cast to numbers so that "10" sorts after "9". A non-numeric TokenNo
-            ' in the branch makes the cast fail, and the failure surfaces through VSTLError. A
+            ' in the branch makes the cast fail, and the failure surfaces through LANVOVEXError. A
             ' null status counts as unused.
             If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 sSql = "select TokenNo from TOKENMASTER where nvl(status,0) = 0 and BranchCode = " & BranchCode & " Order By to_number(TokenNo)"
@@ -170,7 +170,7 @@ Public Class dTokenMaster
             rs = OpenDataTable(sSql, TableName, True)
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnUsedTokens", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUnUsedTokens", gModuleName, True)
         Finally
             ' Clearing rs here does not affect the table already returned.
             rs = Nothing
@@ -191,7 +191,7 @@ Public Class dTokenMaster
             rs = OpenDataTable(sSql, TableName, True)
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUsedTokens", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUsedTokens", gModuleName, True)
         Finally
             rs = Nothing
         End Try
@@ -277,7 +277,7 @@ Public Class dTouchScreen
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTScrAcLstGrid", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetTScrAcLstGrid", gModuleName, True)
         Finally
             ' The Finally block runs even after Exit Function. Clearing Rs does not affect the
             ' table already assigned as the result.
@@ -338,7 +338,7 @@ Public Class dTouchScreen
             strDetails = GetStrings(Rs, "^", "|")
             GetTScrAcDetail = strDetails
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTScrAcDetail", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetTScrAcDetail", gModuleName, True)
         End Try
     End Function
 
@@ -396,7 +396,7 @@ Public Class dTouchScreen
 
             GetTScrOtherDetail = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTScrOtherDetail", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetTScrOtherDetail", gModuleName, True)
         End Try
     End Function
 
@@ -441,7 +441,7 @@ Public Class dTouchScreen
             ' Null drawing power and amount come back as 0.
             GetTScrLimitDetail = GetStrings(rs, "^", "|")
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTScrLimitDetail", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetTScrLimitDetail", gModuleName, True)
         End Try
     End Function
     Public Function FDRatePattern(ByVal intRatePattern As Short, ByVal pBranchId As Integer) As DataTable
@@ -473,7 +473,7 @@ Public Class dTouchScreen
             End If
             FDRatePattern = rs
         Catch ex As Exception
-            Throw VSTLError(ex, "FDRatePattern", gModuleName, True)
+            Throw LANVOVEXError(ex, "FDRatePattern", gModuleName, True)
         Finally
             rs1 = Nothing
             rs = Nothing
@@ -524,7 +524,7 @@ Public Class dTouchScreen
             ' An empty table name is passed because the rows join two tables.
             Return OpenDataTable(stbRatePattern.ToString().Trim(), "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "FDRatePatternNew", gModuleName, True)
+            Throw LANVOVEXError(ex, "FDRatePatternNew", gModuleName, True)
         End Try
     End Function
 
@@ -604,7 +604,7 @@ Public Class dTppInsuranceTrn
             rs = OpenDataTable(strQuery, TableName, True)
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -662,7 +662,7 @@ Public Class dTppInsuranceTrn
             rs = OpenDataTable(SQl, TableName, True)
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
 
     End Function

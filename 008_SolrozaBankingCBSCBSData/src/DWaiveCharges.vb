@@ -18,7 +18,7 @@ Public Class dWaiveCharges
             End If
             Return OpenDataTable(strSQL, tablename, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
@@ -39,7 +39,7 @@ Public Class dWaiveCharges
             End If
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     Public Function GetAutoNo() As Integer
@@ -55,7 +55,7 @@ Public Class dWaiveCharges
             rs = OpenDataTable(Strsql, tablename, True)
             Return CInt(rs.Rows(0).Item("Auto"))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAutoNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAutoNo", gModuleName, True)
         End Try
     End Function
     Public Function GetUnauthorisedList(ByVal mBranchCode As Integer) As DataTable
@@ -66,7 +66,7 @@ Public Class dWaiveCharges
             strSQL = "select Auto,w.AcNo,a.Name,RevChgAmt,Remarks,u.alphacode from WaiveCharges w,accounts a,users u where w.Acno =a.acno and W.opr = u.code and " & GetIsNullForSQL() & "(w.authorised,0) = 0 and w.branchcode =  " & mBranchCode
             Return OpenDataTable(strSQL, tablename, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnauthorisedList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUnauthorisedList", gModuleName, True)
         End Try
     End Function
 End Class

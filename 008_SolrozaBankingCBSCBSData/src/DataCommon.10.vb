@@ -455,7 +455,7 @@ Partial Public Class DataCommon
             Return True
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "CreateTransferTallyStoredProc", "DataCommon", True)
+            Throw basGen.LANVOVEXError(ex, "CreateTransferTallyStoredProc", "DataCommon", True)
         End Try
 
     End Function

@@ -11,7 +11,7 @@ Partial Public Class DataCommon
 
     ''' <summary>
     ''' This function drops and recreates VSTL_REPLCTR. It returns False with a message only when
-    ''' the bank is not in day-end mode. Any other failure is passed through VSTLError and thrown,
+    ''' the bank is not in day-end mode. Any other failure is passed through LANVOVEXError and thrown,
     ''' so callers must handle both outcomes.
     ''' </summary>
     Public Function CreateLCTRStoredProc(ByRef poutErrMsg As String) As Boolean
@@ -531,7 +531,7 @@ Partial Public Class DataCommon
         Catch ex As Exception
             ' Errors from the lock query, the drop and the create all arrive here; the False
             ' return is reserved for the day-end check.
-            Throw VSTLError(ex, "CreateLCTRStoredProc", "DataCommon", True)
+            Throw LANVOVEXError(ex, "CreateLCTRStoredProc", "DataCommon", True)
         End Try
 
     End Function

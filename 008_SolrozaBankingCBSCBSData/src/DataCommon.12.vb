@@ -46,7 +46,7 @@ Partial Public Class DataCommon
                 ex.Data("ConnString") = "Server=" & Me.Conn.DataSource & ";Database=" & Me.Conn.Database
             End If
             ex.Data("StoredProcName") = strProcName
-            Throw VSTLError(ex, "OpenDataSetWithStoredProc", "DataCommon", True)
+            Throw LANVOVEXError(ex, "OpenDataSetWithStoredProc", "DataCommon", True)
         Finally
             ' This runs after both the Return and the rethrow, so the connection is closed on
             ' every path.
@@ -275,7 +275,7 @@ Partial Public Class DataCommon
             sb = Nothing
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "CreateClgSlipWiseStoredProc", "DataCommon", True)
+            Throw LANVOVEXError(ex, "CreateClgSlipWiseStoredProc", "DataCommon", True)
         End Try
     End Function
 #End Region

@@ -56,7 +56,7 @@ Partial Public Class DataCommon
             CreateTransactionScrollStoredProcs = True
         Catch ex As Exception
             ' Exceptions are wrapped and rethrown rather than returned as False.
-            Throw VSTLError(ex, "CreateTransactionScrollStoredProcs", "DataCommon", True)
+            Throw LANVOVEXError(ex, "CreateTransactionScrollStoredProcs", "DataCommon", True)
         End Try
     End Function
 
@@ -172,7 +172,7 @@ Partial Public Class DataCommon
             CreateFunctionCheckTableExist = True
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "CreateFunctionCheckTableExist", "DataCommon", True)
+            Throw LANVOVEXError(ex, "CreateFunctionCheckTableExist", "DataCommon", True)
         End Try
     End Function
 #End Region

@@ -15,7 +15,7 @@ Partial Public Class DataCommon
     ''' Recreates the trial balance procedure: vstl_GetTrialBalnce for portrait or
     ''' vstl_GetTrialBalnceLandscape for landscape. Returns False with poutErrMsg set, and drops
     ''' nothing, when the bank is not in day-end mode, or when blnReportServer is True and the
-    ''' reporting server cannot be reached. Database errors are wrapped by basGen.VSTLError and
+    ''' reporting server cannot be reached. Database errors are wrapped by basGen.LANVOVEXError and
     ''' thrown, so True means the CREATE ran.
     ''' </summary>
     Public Function CreateTrialBalanceStoredProc(ByRef poutErrMsg As String, ByVal blnLandScape As Boolean, ByVal blnReportServer As Boolean) As Boolean
@@ -1640,7 +1640,7 @@ Partial Public Class DataCommon
             strCmd = Nothing
             Return True
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "CreateTrialBalanceStoredProc", "DataCommon", True)
+            Throw basGen.LANVOVEXError(ex, "CreateTrialBalanceStoredProc", "DataCommon", True)
         End Try
     End Function
 

@@ -18,7 +18,7 @@ Partial Public Class DataCommon
     ''' Drops and recreates either VSTL_REPProfitLoss (portrait) or VSTL_REPProfitLossLandScape, and
     ''' only the chosen variant is touched. Returns False with poutErrMsg set when the bank is not
     ''' locked for day-end or a requested reporting server cannot be reached. Any other failure is
-    ''' thrown, wrapped by VSTLError.
+    ''' thrown, wrapped by LANVOVEXError.
     ''' </summary>
     Public Function CreateProfitLossStoredProc(ByRef poutErrMsg As String, ByVal blnLandScape As Boolean, ByVal blnReportServer As Boolean) As Boolean
 
@@ -1375,7 +1375,7 @@ Partial Public Class DataCommon
         Catch ex As Exception
             ' Callers get False only from the two checks at the top. Database errors reach them as
             ' exceptions.
-            Throw VSTLError(ex, "CreateProfitLossStoredProc", "DataCommon", True)
+            Throw LANVOVEXError(ex, "CreateProfitLossStoredProc", "DataCommon", True)
         End Try
     End Function
 

@@ -36,7 +36,7 @@ Partial Public Class DataCommon
             Return oAdp
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetDataAdapter", NameOf(DataCommon), True)
+            Throw basGen.LANVOVEXError(ex, "GetDataAdapter", NameOf(DataCommon), True)
         Finally
             ' Clearing the local here does not affect the adapter already returned.
             oAdp = Nothing
@@ -64,7 +64,7 @@ Partial Public Class DataCommon
             Return oAdp
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetDataAdapter", NameOf(DataCommon), True)
+            Throw basGen.LANVOVEXError(ex, "GetDataAdapter", NameOf(DataCommon), True)
         Finally
             oAdp = Nothing
         End Try
@@ -94,7 +94,7 @@ Partial Public Class DataCommon
 
             Return oCmdBuilder
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetCommandBuilder", NameOf(DataCommon), True)
+            Throw basGen.LANVOVEXError(ex, "GetCommandBuilder", NameOf(DataCommon), True)
         Finally
             oCmdBuilder = Nothing
         End Try
@@ -131,7 +131,7 @@ Partial Public Class DataCommon
                 ex.Data.Add("ConnString", "Server=" & Conn.DataSource & ";Database=" & Conn.Database)
             End If
             ex.Data.Add("TableName", TableName)
-            Throw basGen.VSTLError(ex, "OpenDataTable -" & strSQL, NameOf(DataCommon), True)
+            Throw basGen.LANVOVEXError(ex, "OpenDataTable -" & strSQL, NameOf(DataCommon), True)
         Finally
             ' When pCloseConn is False, the connection stays open for the caller's next call, and
             ' the caller must close it later.
@@ -169,7 +169,7 @@ Partial Public Class DataCommon
                 ex.Data.Add("ConnString", "Server=" & pConnObj.DataSource & ";Database=" & pConnObj.Database)
             End If
             ex.Data.Add("TableName", TableName)
-            Throw basGen.VSTLError(ex, "OpenDataTable -" & strSQL, NameOf(DataCommon), True)
+            Throw basGen.LANVOVEXError(ex, "OpenDataTable -" & strSQL, NameOf(DataCommon), True)
         Finally
             If oAdp IsNot Nothing Then oAdp.Dispose()
             oDt = Nothing
@@ -187,7 +187,7 @@ Partial Public Class DataCommon
         Try
             Return Me.GetNextAutoNo(TableName, "Auto")
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetNextAutoNo", NameOf(DataCommon), True)
+            Throw basGen.LANVOVEXError(ex, "GetNextAutoNo", NameOf(DataCommon), True)
         End Try
 
     End Function
@@ -213,7 +213,7 @@ Partial Public Class DataCommon
 
             GetNextAutoNo = GetNextAutoNo + 1
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetNextAutoNo", NameOf(DataCommon), True)
+            Throw basGen.LANVOVEXError(ex, "GetNextAutoNo", NameOf(DataCommon), True)
         Finally
             Rs = Nothing
         End Try
@@ -245,7 +245,7 @@ Partial Public Class DataCommon
         Try
             Return Me.GetNextAutoNo(TableName, "Code")
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetNextCodeNo", NameOf(DataCommon), True)
+            Throw basGen.LANVOVEXError(ex, "GetNextCodeNo", NameOf(DataCommon), True)
         End Try
 
     End Function
@@ -294,7 +294,7 @@ Partial Public Class DataCommon
             GetStrings = sTempString
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetStrings", NameOf(DataCommon), True)
+            Throw basGen.LANVOVEXError(ex, "GetStrings", NameOf(DataCommon), True)
         End Try
 
     End Function
@@ -366,7 +366,7 @@ Partial Public Class DataCommon
 
             Return oRS
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "RunSPReturnRS", NameOf(DataCommon), True)
+            Throw basGen.LANVOVEXError(ex, "RunSPReturnRS", NameOf(DataCommon), True)
         Finally
             If oCmd IsNot Nothing Then oCmd.Dispose()
             oCmd = Nothing
@@ -433,7 +433,7 @@ Partial Public Class DataCommon
             oAdp = GetDataAdapter(oCmd)
             RunStoredProcessDt = True
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "RunSPReturnRS", NameOf(DataCommon), True)
+            Throw basGen.LANVOVEXError(ex, "RunSPReturnRS", NameOf(DataCommon), True)
         Finally
             If oCmd IsNot Nothing Then oCmd.Dispose()
             oCmd = Nothing

@@ -1,5 +1,5 @@
 Imports iCBSEnums.enumGen
-Imports Functions.basGen
+Imports Solroza.Banking.CBS.CBSData.basGen
 Imports Solroza.Banking.CBS
 Imports System.Data.OracleClient
 Imports VB6 = Microsoft.VisualBasic.Compatibility

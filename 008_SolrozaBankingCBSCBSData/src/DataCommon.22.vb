@@ -235,7 +235,7 @@ Partial Public Class DataCommon
             strSql = Nothing
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "CreateTransferBatchSumm", "DataCommon", True)
+            Throw LANVOVEXError(ex, "CreateTransferBatchSumm", "DataCommon", True)
         End Try
     End Function
 
@@ -245,7 +245,7 @@ Partial Public Class DataCommon
             ' rethrown.
             Return CDate(ExecuteScalar("select workingdate from bankparameters", True))
         Catch ex As Exception
-            Throw VSTLError(ex, "getWorkingDate", "DataCommon", True)
+            Throw LANVOVEXError(ex, "getWorkingDate", "DataCommon", True)
         Finally
 
         End Try
@@ -286,7 +286,7 @@ Partial Public Class DataCommon
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "getBankNature", "DataCommon", True)
+            Throw LANVOVEXError(ex, "getBankNature", "DataCommon", True)
         End Try
     End Function
 
@@ -315,7 +315,7 @@ Partial Public Class DataCommon
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "getAcTypeWiseCharges", "DataCommon", True)
+            Throw LANVOVEXError(ex, "getAcTypeWiseCharges", "DataCommon", True)
         End Try
     End Function
 
@@ -385,7 +385,7 @@ Partial Public Class DataCommon
             End If
             Return Message.Trim
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBusinessMessage", "DataCommon", True)
+            Throw LANVOVEXError(ex, "GetBusinessMessage", "DataCommon", True)
         Finally
             If Not IsNothing(MyResourceManger) Then
                 MyResourceManger.ReleaseAllResources()
@@ -414,7 +414,7 @@ Partial Public Class DataCommon
             If (shtTrnDay = 31 And shtTrnMonth = 3) Or (shtTrnDay = 30 And shtTrnMonth = 9) Then blnHalfYearEnd = True
             If (shtTrnDay = 31 And shtTrnMonth = 3) Then blnYearEnd = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMonthEndType", "DataCommon", True)
+            Throw LANVOVEXError(ex, "GetMonthEndType", "DataCommon", True)
         End Try
     End Sub
 
@@ -445,7 +445,7 @@ Partial Public Class DataCommon
             If (shtTrnDay = 31 And shtTrnMonth = 3) Or (shtTrnDay = 30 And shtTrnMonth = 6) Or (shtTrnDay = 30 And shtTrnMonth = 9) Or (shtTrnDay = 31 And shtTrnMonth = 12) Then Return True
             Return False
         Catch ex As Exception
-            Throw VSTLError(ex, "IsQuarterEndDate", "DataCommon", True)
+            Throw LANVOVEXError(ex, "IsQuarterEndDate", "DataCommon", True)
         End Try
     End Function
 
@@ -471,7 +471,7 @@ Partial Public Class DataCommon
                 ' connection string.
                 ex.Data.Add("ConnString", "Server=" & tmpCon.DataSource & ";Database=" & tmpCon.Database)
             End If
-            Throw VSTLError(ex, "OpenDataTableIB", "DataCommon", True)
+            Throw LANVOVEXError(ex, "OpenDataTableIB", "DataCommon", True)
         Finally
             ' Closing and disposing here runs on both success and failure, so no connection is
             ' left open.
@@ -496,7 +496,7 @@ Partial Public Class DataCommon
             If (shtTrnDay = 1 And shtTrnMonth = 4) Or (shtTrnDay = 1 And shtTrnMonth = 7) Or (shtTrnDay = 1 And shtTrnMonth = 10) Or (shtTrnDay = 1 And shtTrnMonth = 1) Then Return True
             Return False
         Catch ex As Exception
-            Throw VSTLError(ex, "IsQuarterEndDate", "BusinessCommon", True)
+            Throw LANVOVEXError(ex, "IsQuarterEndDate", "BusinessCommon", True)
         End Try
     End Function
 

@@ -36,7 +36,7 @@ Partial Public Class DataCommon
             End Select
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFinYearQuarterNumber", "BusinessCommon", True)
+            Throw LANVOVEXError(ex, "GetFinYearQuarterNumber", "BusinessCommon", True)
         End Try
     End Function
 
@@ -70,7 +70,7 @@ Partial Public Class DataCommon
             End Select
             Exit Sub
         Catch ex As Exception
-            Throw VSTLError(ex, "GetQuarterStEnDate", "BusinessCommon", True)
+            Throw LANVOVEXError(ex, "GetQuarterStEnDate", "BusinessCommon", True)
         End Try
     End Sub
 #End Region
@@ -98,7 +98,7 @@ Partial Public Class DataCommon
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckSequenceExists", "DataCommon", True)
+            Throw LANVOVEXError(ex, "CheckSequenceExists", "DataCommon", True)
         End Try
     End Function
 
@@ -229,7 +229,7 @@ Partial Public Class DataCommon
             sql = Nothing
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "CreateIntdetailusUpdateStoredProc", "DataCommon", True)
+            Throw LANVOVEXError(ex, "CreateIntdetailusUpdateStoredProc", "DataCommon", True)
         End Try
     End Function
 
@@ -250,7 +250,7 @@ Partial Public Class DataCommon
             Return obj
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcCurrency", "DataCommon", True)
+            Throw LANVOVEXError(ex, "GetAcCurrency", "DataCommon", True)
         Finally
             obj = Nothing
         End Try
@@ -286,7 +286,7 @@ Partial Public Class DataCommon
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBaseTypeNew", "Datacommon", True)
+            Throw LANVOVEXError(ex, "GetBaseTypeNew", "Datacommon", True)
         Finally
             obj = Nothing
         End Try
@@ -314,7 +314,7 @@ Partial Public Class DataCommon
                 Return CDbl(obj) + 1
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextBranchRunningNoWithoutUpdate", "DataCommon", True)
+            Throw LANVOVEXError(ex, "GetNextBranchRunningNoWithoutUpdate", "DataCommon", True)
         End Try
     End Function
     ''' <summary>
@@ -418,7 +418,7 @@ Partial Public Class DataCommon
             ExecuteQuery(pSql, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "ProcessForexDayBegin", "DataCommon", True)
+            Throw LANVOVEXError(ex, "ProcessForexDayBegin", "DataCommon", True)
         Finally
 
 
@@ -524,7 +524,7 @@ Partial Public Class DataCommon
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "DropTempTableExist", "DataCommom", True)
+            Throw LANVOVEXError(ex, "DropTempTableExist", "DataCommom", True)
         End Try
 
     End Function
@@ -552,7 +552,7 @@ Partial Public Class DataCommon
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetValidChqPeriod", "DataCommon", True)
+            Throw LANVOVEXError(ex, "GetValidChqPeriod", "DataCommon", True)
         End Try
 
     End Function

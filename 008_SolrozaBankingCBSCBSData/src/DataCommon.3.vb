@@ -206,14 +206,14 @@ Nextstep:
             If DBType = DataBaseTypeEnum.MSAccess Or DBType = DataBaseTypeEnum.Oracle Then
                 ObjDBConn = New OleDb.OleDbConnection
                 ObjDBTran = CType(ObjDBConn, OleDb.OleDbConnection).BeginTransaction
-                ObjDBConn.ConnectionString = Me(DBType)
+                ObjDBConn.ConnectionString = ConnectionString(DBType)
             ElseIf DBType = DataBaseTypeEnum.Odbc Then
                 ObjDBConn = New Odbc.OdbcConnection
                 ObjDBTran = CType(ObjDBConn, Odbc.OdbcConnection).BeginTransaction
-                ObjDBConn.ConnectionString = Me(DBType)
+                ObjDBConn.ConnectionString = ConnectionString(DBType)
             End If
             If ObjDBConn.State = ConnectionState.Open Then ObjDBConn.Close()
-            ObjDBConn.ConnectionString = Me(DBType)
+            ObjDBConn.ConnectionString = ConnectionString(DBType)
             ObjDBConn.Open()
         Catch ex As Exception
             Throw LANVOVEXError(ex, "OpenConnection", "DataCommom", True)

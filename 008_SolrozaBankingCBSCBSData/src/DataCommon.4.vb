@@ -37,7 +37,7 @@ Partial Public Class DataCommon
             Return True
         Catch ex As Exception
             ' Failures are rethrown wrapped, never returned as False.
-            Throw basGen.VSTLError(ex, "DropStoredProcedure", "DataCommon", True)
+            Throw basGen.LANVOVEXError(ex, "DropStoredProcedure", "DataCommon", True)
         End Try
     End Function
 End Class

@@ -526,7 +526,7 @@ Partial Public Class DataCommon
         Catch ex As Exception
             ' Every failure, including the create statement itself, is wrapped with this method
             ' and class name and thrown, never returned as False.
-            Throw basGen.VSTLError(ex, "CreateDailyTransStoredProc", "DataCommon", True)
+            Throw basGen.LANVOVEXError(ex, "CreateDailyTransStoredProc", "DataCommon", True)
         End Try
     End Function
 #End Region

@@ -288,7 +288,7 @@ Partial Public Class DataCommon
             blnSuccess = True
             Return blnSuccess
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "CreateAlertMarkingStoredProc", "DataCommon", True)
+            Throw basGen.LANVOVEXError(ex, "CreateAlertMarkingStoredProc", "DataCommon", True)
         End Try
     End Function
     ''' <summary>
@@ -435,7 +435,7 @@ Partial Public Class DataCommon
             blnSuccess = True
             Return blnSuccess
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "CreateWeeklyStoreProc", "DataCommon", True)
+            Throw basGen.LANVOVEXError(ex, "CreateWeeklyStoreProc", "DataCommon", True)
         End Try
     End Function
     ''' <summary>
@@ -453,7 +453,7 @@ Partial Public Class DataCommon
             objParam.Value = pValue
             Return objParam
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetDBParameter", "DataCommon", True)
+            Throw basGen.LANVOVEXError(ex, "GetDBParameter", "DataCommon", True)
         End Try
 
     End Function
@@ -497,7 +497,7 @@ Partial Public Class DataCommon
             Query &= " AND UPPER(b.LangID)='" & CurrentCulture & "' WHERE UPPER(a.LangID)='EN-US'"
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetSubQueryForLangDesc", "DataCommon", True)
+            Throw basGen.LANVOVEXError(ex, "GetSubQueryForLangDesc", "DataCommon", True)
         End Try
 
         Return Query
@@ -521,7 +521,7 @@ Partial Public Class DataCommon
             Return IEBStored
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "ExecuteByStoredProcedure", "DataCommon", True)
+            Throw basGen.LANVOVEXError(ex, "ExecuteByStoredProcedure", "DataCommon", True)
         End Try
 
     End Function
@@ -534,7 +534,7 @@ Partial Public Class DataCommon
             Return dt
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetStoredProcedureParameters", "DataCommon", True)
+            Throw basGen.LANVOVEXError(ex, "GetStoredProcedureParameters", "DataCommon", True)
         End Try
 
     End Function
@@ -545,7 +545,7 @@ Partial Public Class DataCommon
             dt = OpenDataTable("SELECT * from ProductIntegration", "ProductIntegration", True)
             Return dt
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetProductIntegrationList", "DataCommon", True)
+            Throw basGen.LANVOVEXError(ex, "GetProductIntegrationList", "DataCommon", True)
         End Try
     End Function
     ''' <summary>
@@ -585,7 +585,7 @@ Partial Public Class DataCommon
                 ex.Data.Add("ConnString", "Server=" & Conn.DataSource & ";Database=" & Conn.Database)
             End If
             ex.Data.Add("StoredProcName", strProcName)
-            Throw basGen.VSTLError(ex, "OpenDataTableWithStoredProc", "DataCommon", True)
+            Throw basGen.LANVOVEXError(ex, "OpenDataTableWithStoredProc", "DataCommon", True)
         Finally
             If pCloseConn Then
                 cnClose()
@@ -620,7 +620,7 @@ Partial Public Class DataCommon
                 ex.Data.Add("ConnString", "Server=" & Conn.DataSource & ";Database=" & Conn.Database)
             End If
             ex.Data.Add("StoredProcName", strProcName)
-            Throw basGen.VSTLError(ex, "OpenDataTableWithStoredProc", "DataCommon", True)
+            Throw basGen.LANVOVEXError(ex, "OpenDataTableWithStoredProc", "DataCommon", True)
         Finally
             cnClose()
             DA = Nothing
@@ -640,7 +640,7 @@ Partial Public Class DataCommon
             objParam.Value = pValue
             Return objParam
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetDBParameterWithoutCMD", "DataCommon", True)
+            Throw basGen.LANVOVEXError(ex, "GetDBParameterWithoutCMD", "DataCommon", True)
         End Try
     End Function
 

@@ -74,37 +74,37 @@ Partial Public Class DataCommon
             ' syntax, so this insert runs only against a SQL Server connection. The trailing
             ' SELECT passes the identity out through @p11.
             dbcmd = GetDataCommand("INSERT INTO " & dt.TableName & " ([BranchCode], [FunctionID], [StartTime], [EndTime], [UserID], [TerminalID], [Status], [ClientIP], [MacAuto], [AppServerName]) VALUES (@p1, @p2, @p3, @p4, @p5, @p6, @p7, @p8, @p9, @p10);SELECT @p11=SCOPE_IDENTITY();")
-            dbparam = GetDBParameter(dbcmd, "@p1", DbType.Int32, Nothing, ParameterDirection.Input)
+            dbparam = GetDBParameter(dbcmd, "@p1", System.Data.DbType.Int32, Nothing, ParameterDirection.Input)
             dbparam.SourceColumn = "BranchCode"
             dbcmd.Parameters.Add(dbparam)
-            dbparam = GetDBParameter(dbcmd, "@p2", DbType.Int32, Nothing, ParameterDirection.Input)
+            dbparam = GetDBParameter(dbcmd, "@p2", System.Data.DbType.Int32, Nothing, ParameterDirection.Input)
             dbparam.SourceColumn = "FunctionID"
             dbcmd.Parameters.Add(dbparam)
-            dbparam = GetDBParameter(dbcmd, "@p3", DbType.DateTime, Nothing, ParameterDirection.Input)
+            dbparam = GetDBParameter(dbcmd, "@p3", System.Data.DbType.DateTime, Nothing, ParameterDirection.Input)
             dbparam.SourceColumn = "StartTime"
             dbcmd.Parameters.Add(dbparam)
-            dbparam = GetDBParameter(dbcmd, "@p4", DbType.DateTime, Nothing, ParameterDirection.Input)
+            dbparam = GetDBParameter(dbcmd, "@p4", System.Data.DbType.DateTime, Nothing, ParameterDirection.Input)
             dbparam.SourceColumn = "EndTime"
             dbcmd.Parameters.Add(dbparam)
-            dbparam = GetDBParameter(dbcmd, "@p5", DbType.Int32, Nothing, ParameterDirection.Input)
+            dbparam = GetDBParameter(dbcmd, "@p5", System.Data.DbType.Int32, Nothing, ParameterDirection.Input)
             dbparam.SourceColumn = "UserID"
             dbcmd.Parameters.Add(dbparam)
-            dbparam = GetDBParameter(dbcmd, "@p6", DbType.Int32, Nothing, ParameterDirection.Input)
+            dbparam = GetDBParameter(dbcmd, "@p6", System.Data.DbType.Int32, Nothing, ParameterDirection.Input)
             dbparam.SourceColumn = "TerminalID"
             dbcmd.Parameters.Add(dbparam)
-            dbparam = GetDBParameter(dbcmd, "@p7", DbType.Int32, Nothing, ParameterDirection.Input)
+            dbparam = GetDBParameter(dbcmd, "@p7", System.Data.DbType.Int32, Nothing, ParameterDirection.Input)
             dbparam.SourceColumn = "Status"
             dbcmd.Parameters.Add(dbparam)
-            dbparam = GetDBParameter(dbcmd, "@p8", DbType.String, Nothing, ParameterDirection.Input)
+            dbparam = GetDBParameter(dbcmd, "@p8", System.Data.DbType.String, Nothing, ParameterDirection.Input)
             dbparam.SourceColumn = "ClientIP"
             dbcmd.Parameters.Add(dbparam)
-            dbparam = GetDBParameter(dbcmd, "@p9", DbType.Int32, Nothing, ParameterDirection.Input)
+            dbparam = GetDBParameter(dbcmd, "@p9", System.Data.DbType.Int32, Nothing, ParameterDirection.Input)
             dbparam.SourceColumn = "MacAuto"
             dbcmd.Parameters.Add(dbparam)
-            dbparam = GetDBParameter(dbcmd, "@p10", DbType.String, Nothing, ParameterDirection.Input)
+            dbparam = GetDBParameter(dbcmd, "@p10", System.Data.DbType.String, Nothing, ParameterDirection.Input)
             dbparam.SourceColumn = "AppServerName"
             dbcmd.Parameters.Add(dbparam)
-            dbparam = GetDBParameter(dbcmd, "@p11", DbType.Int32, Nothing, ParameterDirection.Output)
+            dbparam = GetDBParameter(dbcmd, "@p11", System.Data.DbType.Int32, Nothing, ParameterDirection.Output)
             dbparam.SourceColumn = "Auto"
             dbcmd.Parameters.Add(dbparam)
             daCurrent.InsertCommand = dbcmd
@@ -123,7 +123,7 @@ Partial Public Class DataCommon
             Return True
         Catch ex As Exception
             ex.Data.Add("TableName", dt.TableName)
-            Throw VSTLError(ex, "UpdateDataTableForAccessLog", "DataCommon", True)
+            Throw LANVOVEXError(ex, "UpdateDataTableForAccessLog", "DataCommon", True)
         Finally
             ' Runs on success and on failure, so the connection is closed either way.
             cnClose()
@@ -150,7 +150,7 @@ Partial Public Class DataCommon
 
             Return lngID
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextAutoNo", "DataCommon", True)
+            Throw LANVOVEXError(ex, "GetNextAutoNo", "DataCommon", True)
         End Try
     End Function
 
@@ -249,7 +249,7 @@ Partial Public Class DataCommon
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMthlyTrnForDate", "DataCommom", True)
+            Throw LANVOVEXError(ex, "GetMthlyTrnForDate", "DataCommom", True)
         End Try
 
         Return strMonSar
@@ -269,7 +269,7 @@ Partial Public Class DataCommon
             strYear = pDate.Year
             strMonAndDate = strDate + "/" + strMonth + "/" + strYear
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMonAndDate", "DataCommom", True)
+            Throw LANVOVEXError(ex, "GetMonAndDate", "DataCommom", True)
         End Try
 
         Return strMonAndDate
@@ -304,7 +304,7 @@ Partial Public Class DataCommon
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLastAppliedIntrestAmount", "DataCommom", True)
+            Throw LANVOVEXError(ex, "GetLastAppliedIntrestAmount", "DataCommom", True)
         End Try
     End Function
 
@@ -332,7 +332,7 @@ Partial Public Class DataCommon
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetYearEndDate", "DataCommom", True)
+            Throw LANVOVEXError(ex, "GetYearEndDate", "DataCommom", True)
         End Try
     End Function
 

@@ -29,7 +29,7 @@ Partial Public Class DataCommon
                 ex.Data.Add("ConnString", "Server=" & Conn.DataSource & ";" & "Database=" & Conn.Database)
             End If
             ex.Data.Add("TableName", TableName)
-            Throw VSTLError(ex, "OpenDataTable", "DataCommon", False)
+            Throw LANVOVEXError(ex, "OpenDataTable", "DataCommon", False)
         Finally
             ' Passing False for pCloseConn leaves the connection open for the caller's next query.
             If pCloseConn Then cnClose()
@@ -63,7 +63,7 @@ Partial Public Class DataCommon
                 ex.Data.Add("ConnString", "Server=" & Conn.DataSource & ";" & "Database=" & Conn.Database)
             End If
             ex.Data.Add("TableName", TableName)
-            Throw VSTLError(ex, "OpenDataTableForReportingServer", "DataCommon", True)
+            Throw LANVOVEXError(ex, "OpenDataTableForReportingServer", "DataCommon", True)
         Finally
             blnUseReportingServer = False
             If pCloseConn Then cnClose()

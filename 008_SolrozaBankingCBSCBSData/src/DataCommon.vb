@@ -201,7 +201,7 @@ Partial Public Class DataCommon
 
             End If
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "cnOpen", "DataCommon", True)
+            Throw basGen.LANVOVEXError(ex, "cnOpen", "DataCommon", True)
         End Try
 
     End Sub
@@ -210,7 +210,7 @@ Partial Public Class DataCommon
             cnOpen()
             Return Conn
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "getConnObj", "DataCommon", True)
+            Throw basGen.LANVOVEXError(ex, "getConnObj", "DataCommon", True)
         End Try
     End Function
     Protected Function cnOpenSP() As Common.DbConnection
@@ -241,7 +241,7 @@ Partial Public Class DataCommon
                 Return connSP
             End If
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "cnOpenSP", "DataCommon", True)
+            Throw basGen.LANVOVEXError(ex, "cnOpenSP", "DataCommon", True)
         End Try
     End Function
     Public Sub cnClose()
@@ -254,7 +254,7 @@ Partial Public Class DataCommon
                 Conn = Nothing
             End If
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "cnClose", "DataCommon", True)
+            Throw basGen.LANVOVEXError(ex, "cnClose", "DataCommon", True)
         Finally
         End Try
     End Sub
@@ -289,7 +289,7 @@ Partial Public Class DataCommon
             End If
             Return ds
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "OpenDataSet", "DataCommon", True)
+            Throw basGen.LANVOVEXError(ex, "OpenDataSet", "DataCommon", True)
         Finally
             If dt IsNot Nothing Then
                 dt.Dispose()
@@ -321,7 +321,7 @@ Partial Public Class DataCommon
 
             Return ds
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "OpenDataSet", "DataCommon", True)
+            Throw basGen.LANVOVEXError(ex, "OpenDataSet", "DataCommon", True)
         Finally
             If dt IsNot Nothing Then
                 dt.Dispose()
@@ -342,7 +342,7 @@ Partial Public Class DataCommon
         Try
             Return UpdateDataTable(dt, False)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "UpdateDataTable", "DataCommon", True)
+            Throw basGen.LANVOVEXError(ex, "UpdateDataTable", "DataCommon", True)
         End Try
     End Function
     Protected Function UpdateDataTableOpenConn(ByRef dt As System.Data.DataTable) As Boolean
@@ -366,7 +366,7 @@ Partial Public Class DataCommon
             Return True
         Catch ex As Exception
             ex.Data.Add("TableName", dt.TableName)
-            Throw basGen.VSTLError(ex, "UpdateDataTable", "DataCommon", True)
+            Throw basGen.LANVOVEXError(ex, "UpdateDataTable", "DataCommon", True)
         Finally
             If objda IsNot Nothing Then
                 objda.Dispose()
@@ -409,7 +409,7 @@ Partial Public Class DataCommon
             ' The table name is added so the wrapped error shows which table failed to save.
             ex.Data.Add("TableName", dt.TableName)
 
-            Throw basGen.VSTLError(ex, "UpdateDataTable", "DataCommon", True)
+            Throw basGen.LANVOVEXError(ex, "UpdateDataTable", "DataCommon", True)
         Finally
             cnClose()
             If objda IsNot Nothing Then
@@ -446,7 +446,7 @@ Partial Public Class DataCommon
             End If
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "BulkInsertTable", "DataCommon", True)
+            Throw basGen.LANVOVEXError(ex, "BulkInsertTable", "DataCommon", True)
         Finally
             cnClose()
         End Try
@@ -515,7 +515,7 @@ Partial Public Class DataCommon
         Catch ex As Exception
             ex.Data.Add("TableName", dt.TableName)
 
-            Throw basGen.VSTLError(ex, "UpdateDataTable", "DataCommon", True)
+            Throw basGen.LANVOVEXError(ex, "UpdateDataTable", "DataCommon", True)
         Finally
             If objda IsNot Nothing Then
                 objda.Dispose()
@@ -548,7 +548,7 @@ Partial Public Class DataCommon
             Return True
         Catch ex As Exception
             ex.Data.Add("TableName", dt.TableName)
-            Throw basGen.VSTLError(ex, "UpdateDataTable", "DataCommon", True)
+            Throw basGen.LANVOVEXError(ex, "UpdateDataTable", "DataCommon", True)
         Finally
             cnClose()
             If objda IsNot Nothing Then
@@ -586,7 +586,7 @@ Partial Public Class DataCommon
             ' error never leaves it open. A second cnClose in the Finally does nothing because
             ' Conn is then Nothing.
             cnClose()
-            Throw basGen.VSTLError(ex, "ExecuteQuery -" & strQuery, "DataCommon", True)
+            Throw basGen.LANVOVEXError(ex, "ExecuteQuery -" & strQuery, "DataCommon", True)
 
 
         Finally
@@ -613,7 +613,7 @@ Partial Public Class DataCommon
             End If
             Return iRows
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "ExecuteQueryOverLoaded -" & strQuery, "DataCommon", True)
+            Throw basGen.LANVOVEXError(ex, "ExecuteQueryOverLoaded -" & strQuery, "DataCommon", True)
         Finally
             If ocmd IsNot Nothing Then
                 ocmd.Dispose()
@@ -639,7 +639,7 @@ Partial Public Class DataCommon
 
 
             cnClose()
-            Throw basGen.VSTLError(ex, "ExecuteQuery", "DataCommon", False)
+            Throw basGen.LANVOVEXError(ex, "ExecuteQuery", "DataCommon", False)
 
 
         Finally
@@ -667,7 +667,7 @@ Partial Public Class DataCommon
             pOutConnObject = Conn
             Return Conn.BeginTransaction
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetTransactionObject", "DataCommon", True)
+            Throw basGen.LANVOVEXError(ex, "GetTransactionObject", "DataCommon", True)
         End Try
     End Function
     Protected Function ExecuteScalar(ByVal strQuery As String, Optional ByVal CloseTheConnection As Boolean = True) As Object
@@ -690,7 +690,7 @@ Partial Public Class DataCommon
             oValue = ocmd.ExecuteScalar()
             Return oValue
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "ExecuteScalar - " & strQuery, "DataCommon", True)
+            Throw basGen.LANVOVEXError(ex, "ExecuteScalar - " & strQuery, "DataCommon", True)
 
         Finally
             If ocmd IsNot Nothing Then
@@ -724,7 +724,7 @@ Partial Public Class DataCommon
             oValue = ocmd.ExecuteScalar()
             Return oValue
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "ExecuteScalarOverloaded - " & strQuery, "DataCommon", True)
+            Throw basGen.LANVOVEXError(ex, "ExecuteScalarOverloaded - " & strQuery, "DataCommon", True)
         Finally
             If ocmd Is Nothing = False Then
                 ocmd.Dispose()
@@ -749,7 +749,7 @@ Partial Public Class DataCommon
 
             Return iRows
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "ExecuteCommand", "DataCommon", True)
+            Throw basGen.LANVOVEXError(ex, "ExecuteCommand", "DataCommon", True)
         Finally
             If CloseConn Then
                 cnClose()
@@ -798,7 +798,7 @@ Partial Public Class DataCommon
                 ex.Data.Add("ConnString", "Server=" & Conn.DataSource & ";Database=" & Conn.Database)
             End If
             ex.Data.Add("TableName", TableName)
-            Throw basGen.VSTLError(ex, "OpenDataTable -" & strSQL, "DataCommon", True)
+            Throw basGen.LANVOVEXError(ex, "OpenDataTable -" & strSQL, "DataCommon", True)
         Finally
             If pCloseConn Then
                 cnClose()
@@ -835,7 +835,7 @@ Partial Public Class DataCommon
         Catch ex As Exception
 
 
-            Throw basGen.VSTLError(ex, "GetDataCommond", "DataCommon", True)
+            Throw basGen.LANVOVEXError(ex, "GetDataCommond", "DataCommon", True)
         Finally
 
         End Try
@@ -871,7 +871,7 @@ Partial Public Class DataCommon
         Catch ex As Exception
 
 
-            Throw basGen.VSTLError(ex, "GetDataCommondOverLoaded", "DataCommon", True)
+            Throw basGen.LANVOVEXError(ex, "GetDataCommondOverLoaded", "DataCommon", True)
         Finally
 
         End Try
@@ -899,7 +899,7 @@ Partial Public Class DataCommon
             Return objDA
         Catch ex As Exception
 
-            Throw basGen.VSTLError(ex, "GetDataAdapter", "DataCommon", True)
+            Throw basGen.LANVOVEXError(ex, "GetDataAdapter", "DataCommon", True)
         Finally
             objDA = Nothing
 

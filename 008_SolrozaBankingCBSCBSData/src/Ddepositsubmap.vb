@@ -24,7 +24,7 @@ Public Class Ddepositsubmap
 
 
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecord", gModuleName)
+            Throw LANVOVEXError(exp, "GetRecord", gModuleName)
         End Try
 
     End Function
@@ -33,7 +33,7 @@ Public Class Ddepositsubmap
             InsertUpdateRecord = UpdateDataTable(dt)
 
         Catch exp As Exception
-            Throw VSTLError(exp, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(exp, "InsertUpdateRecord", gModuleName)
         End Try
 
 
@@ -51,7 +51,7 @@ Public Class Ddepositsubmap
             dt = OpenDataTable(sql, TableName)
             Return dt
         Catch exp As Exception
-            Throw VSTLError(exp, "DeleteRecord", gModuleName)
+            Throw LANVOVEXError(exp, "DeleteRecord", gModuleName)
         End Try
 
     End Function
@@ -63,7 +63,7 @@ Public Class Ddepositsubmap
             GetList = OpenDataTable(sQuery, TableName)
 
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecord", gModuleName)
+            Throw LANVOVEXError(exp, "GetRecord", gModuleName)
         End Try
     End Function
 

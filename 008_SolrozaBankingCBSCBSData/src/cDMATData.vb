@@ -26,7 +26,7 @@ Public Class dPMTransaction
             End If
             GetRecord = Me.OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -40,7 +40,7 @@ Public Class dPMTransaction
             End If
             GetRecordByAuto = Me.OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAuto", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByAuto", gModuleName, True)
         End Try
     End Function
 
@@ -61,7 +61,7 @@ Public Class dPMTransaction
             Next
             InsertUpdateRecord = UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     
@@ -85,7 +85,7 @@ Public Class dClientStockMaster
             End If
             GetRecord = Me.OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -101,7 +101,7 @@ Public Class dClientStockMaster
             Next
             InsertUpdateRecord = UpdateDataTable(dt)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -115,7 +115,7 @@ Public Class dClientStockMaster
             ' DpId is matched case-insensitively, and quotes in it are doubled.
             GetList = Me.OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForScript", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForScript", gModuleName, True)
         End Try
     End Function
 
@@ -131,7 +131,7 @@ Public Class dClientStockMaster
             ' also matched case-insensitively.
             GetRecordByScriptCode = Me.OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -146,7 +146,7 @@ Public Class dClientStockMaster
             ' True is returned whenever the update runs without error, even if no row matched.
             MarkStockFromPhysicalToDemat = True
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkStockFromPhysicalToDemat", gModuleName, True)
+            Throw LANVOVEXError(ex, "MarkStockFromPhysicalToDemat", gModuleName, True)
         End Try
     End Function
 
@@ -167,7 +167,7 @@ Public Class dClientStockMaster
             GetClientStockList = Me.OpenDataTable(sQuery, "ClientStockList", True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetClientStockList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetClientStockList", gModuleName, True)
         End Try
     End Function
    

@@ -23,14 +23,14 @@ Public Class dCMSCollAgentCityMap
             End If
             GetRecord = Me.OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
         Try
             InsertUpdateRecord = Me.UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     Public Function GetAutoNo() As Integer
@@ -47,7 +47,7 @@ Public Class dCMSCollAgentCityMap
             GetAutoNo = CInt(Val(ds.Rows(0).Item("CollectionAgentCode")))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAutoNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAutoNo", gModuleName, True)
         End Try
 
     End Function
@@ -59,7 +59,7 @@ Public Class dCMSCollAgentCityMap
             sQuery = dbHelper.GetSelectQuery(TableName) & " where " & Me.GetIsNullForSQL + "(status,0) = 0 "
             GetList = Me.OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
     Public Function DeleteRecord(ByVal pAgentCode As Integer) As Boolean
@@ -70,7 +70,7 @@ Public Class dCMSCollAgentCityMap
             Me.ExecuteQuery(sQuery, True, 180)
             DeleteRecord = True
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "DeleteRecord", gModuleName, True)
         End Try
     End Function
     Public Function GetListAuthorised(ByVal pBranchCode As Integer, Optional ByVal pSpr As Integer = 0) As DataTable
@@ -97,7 +97,7 @@ Public Class dCMSCollAgentCityMap
 
             GetListAuthorised = Me.OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListAuthorised", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListAuthorised", gModuleName, True)
         End Try
     End Function
 End Class
@@ -115,7 +115,7 @@ Public Class dCMSCollAgentMapping
             sQuery = dbHelper.GetSelectQuery(TableName) & " where Auto = " & pAuto
             GetRecord = Me.OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef dt As DataTable) As Boolean
@@ -132,7 +132,7 @@ Public Class dCMSCollAgentMapping
             Next
             InsertUpdateRecord = Me.UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     Public Function GetList(ByVal pBatchId As Integer) As DataTable
@@ -145,7 +145,7 @@ Public Class dCMSCollAgentMapping
             sQuery = sQuery & " Order By Auto"
             GetList = Me.OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
     Public Function GetNextBatchId() As Integer
@@ -159,7 +159,7 @@ Public Class dCMSCollAgentMapping
                 GetNextBatchId = 1
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextBatchId", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNextBatchId", gModuleName, True)
         Finally
             ds = Nothing
         End Try
@@ -171,7 +171,7 @@ Public Class dCMSCollAgentMapping
             sQuery = "select A.AcNo, A.Name from CMSCollAgentMapping C, Accounts A where C.CBSAcNo = A.AcNo and " + Me.GetIsNullForSQL + "(C.Status,0) <> 9 and C.CollectionAgentCode=" & Val(pAgentCode)
             GetAgentMappingList = Me.OpenDataTable(sQuery, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextBatchId", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNextBatchId", gModuleName, True)
         End Try
     End Function
     Public Function GetUnAuthoMappingList(ByVal pBranchId As Integer, ByVal pSpr As Integer) As DataTable
@@ -197,7 +197,7 @@ Public Class dCMSCollAgentMapping
                 "and " + Me.GetIsNullForSQL + "(a.status,0) <> 9  Group by A.BatchId, A.EntryNode,A.CollectionAgentCode,C.Name,U.Alphacode Order by A.BatchId"
             GetUnAuthoMappingList = Me.OpenDataTable(sQuery, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAgentMappingList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAgentMappingList", gModuleName, True)
         End Try
     End Function
 End Class

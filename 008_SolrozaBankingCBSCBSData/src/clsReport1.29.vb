@@ -25,7 +25,7 @@ Partial Public Class ClsReport1
         Try
             ' The list is rebuilt before it is placed into any SQL text, so only digits, an
             ' optional sign and commas reach the query. A bad list throws here and the catch below
-            ' passes it through VSTLError.
+            ' passes it through LANVOVEXError.
             mCountryId = ToCountryCodeList(mCountryId)
             strSQL6 = "country in (" & mCountryId & ")"
 
@@ -312,8 +312,8 @@ Partial Public Class ClsReport1
             Return objCallRpt.m_Report
         Catch Ex As Exception
             ' Every failure, including the ArgumentException from the code list, leaves through
-            ' VSTLError.
-            Throw VSTLError(Ex, "GetNreReport", g_modName)
+            ' LANVOVEXError.
+            Throw LANVOVEXError(Ex, "GetNreReport", g_modName)
         End Try
     End Function
 

@@ -216,7 +216,7 @@ Partial Public Class ClsReport1
             blnDataChk = True
             GetNEWSignature = clsr.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSignature", g_modName, True)
+            Throw LANVOVEXError(ex, "GetSignature", g_modName, True)
         Finally
             blnUseSignServer = False
             ' Oracle holds an ordinary table, so it uses DropTableExist. SQL Server holds a

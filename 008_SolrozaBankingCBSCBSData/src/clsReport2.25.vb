@@ -380,7 +380,7 @@ Partial Public Class ClsReport2
         Catch ex As Exception
             ' Errors are wrapped and rethrown, so the caller gets an exception rather than
             ' Nothing.
-            Throw VSTLError(ex, "GetSizeWise", g_modName, True)
+            Throw LANVOVEXError(ex, "GetSizeWise", g_modName, True)
         End Try
 
     End Function

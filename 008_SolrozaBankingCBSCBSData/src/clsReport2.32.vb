@@ -938,7 +938,7 @@ SUBEXIT:
         Catch ex As Exception
             ' The error is wrapped with this method's name. The Finally block below still runs and
             ' drops the work table.
-            Throw basGen.VSTLError(ex, "GetScrollReport", g_modName, True)
+            Throw basGen.LANVOVEXError(ex, "GetScrollReport", g_modName, True)
         Finally
 
             ' mTempTbl is assigned only in modes 10 and 11. Elsewhere it stays Nothing, which VB

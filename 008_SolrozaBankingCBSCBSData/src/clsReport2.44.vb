@@ -448,7 +448,7 @@ Partial Public Class ClsReport2
         Catch ex As Exception
             ' Every error not caught locally is wrapped with the method name before it is
             ' rethrown.
-            Throw basGen.VSTLError(ex, "GetSinglePartyStatmentDataCenter", g_modName, True)
+            Throw basGen.LANVOVEXError(ex, "GetSinglePartyStatmentDataCenter", g_modName, True)
         End Try
         Return rpt
     End Function

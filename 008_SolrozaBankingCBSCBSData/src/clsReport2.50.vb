@@ -149,7 +149,7 @@ Partial Public Class ClsReport2
 
         Catch ex As Exception
             ' Errors are wrapped with the method and module name before they are rethrown.
-            Throw VSTLError(ex, "GetTrnTallyRep_SP", g_modName, True)
+            Throw LANVOVEXError(ex, "GetTrnTallyRep_SP", g_modName, True)
         Finally
             ' Runs on every exit path, including the early exits.
             If Not IsNothing(dt) Then
@@ -234,7 +234,7 @@ Partial Public Class ClsReport2
             blnData = True
             Return clsreports.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTranAsciiRep", g_modName, True)
+            Throw LANVOVEXError(ex, "GetTranAsciiRep", g_modName, True)
         End Try
 
     End Function
@@ -301,7 +301,7 @@ Partial Public Class ClsReport2
             blnData = True
             Return clsreports.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetInformationOfAdvanceOverDraftReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GetInformationOfAdvanceOverDraftReport", g_modName, True)
         End Try
 
     End Function

@@ -181,7 +181,7 @@ Partial Public Class ClsReport2
                 Return Report.m_Report
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSocietyWiseOverDueReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GetSocietyWiseOverDueReport", g_modName, True)
         End Try
         Return Nothing
     End Function
@@ -345,7 +345,7 @@ Partial Public Class ClsReport2
             blnData = True
             Return Report.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOutStandingRegister", g_modName, True)
+            Throw LANVOVEXError(ex, "GetOutStandingRegister", g_modName, True)
         Finally
             If dt IsNot Nothing Then
                 dt.Rows.Clear()

@@ -88,7 +88,7 @@ Partial Public Class ClsReport2
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnsuccessfulAttempt", g_modName)
+            Throw LANVOVEXError(ex, "GetUnsuccessfulAttempt", g_modName)
 
         End Try
 
@@ -206,7 +206,7 @@ Partial Public Class ClsReport2
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetForgotPassword", g_modName)
+            Throw LANVOVEXError(ex, "GetForgotPassword", g_modName)
         End Try
     End Function
 
@@ -263,7 +263,7 @@ Partial Public Class ClsReport2
             Return (cls.m_Report)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBlackListedCustomerOpened", g_modName)
+            Throw LANVOVEXError(ex, "GetBlackListedCustomerOpened", g_modName)
         Finally
             ' Runs on every exit, including the early returns.
             If dttable IsNot Nothing Then
@@ -315,7 +315,7 @@ Partial Public Class ClsReport2
             blnData = True
             Return (cls.m_Report)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLoanTransRegister", g_modName)
+            Throw LANVOVEXError(ex, "GetLoanTransRegister", g_modName)
         End Try
     End Function
 
@@ -379,7 +379,7 @@ Partial Public Class ClsReport2
             blndata = True
             Return (cls.m_Report)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNEFTRTGSFileDet", g_modName)
+            Throw LANVOVEXError(ex, "GetNEFTRTGSFileDet", g_modName)
         End Try
 
     End Function

@@ -100,7 +100,7 @@ Partial Public Class ClsReport2
         Catch ex As Exception
             ' Every failure is wrapped with the method and module name and rethrown, so the
             ' caller never receives a partly filled report.
-            Throw VSTLError(ex, "GetRecoveryAgnstTarget", g_modName, True)
+            Throw LANVOVEXError(ex, "GetRecoveryAgnstTarget", g_modName, True)
         Finally
             dt = Nothing
         End Try
@@ -179,7 +179,7 @@ Partial Public Class ClsReport2
             '----------------------------------------------------------------------------------'
             Return RepObj.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPaymentFromSalaryAccountsRep", g_modName, True)
+            Throw LANVOVEXError(ex, "GetPaymentFromSalaryAccountsRep", g_modName, True)
         End Try
     End Function
     ''' <summary>
@@ -264,7 +264,7 @@ Partial Public Class ClsReport2
             '--------------------------------------------------------------------------------------------------------------'
             Return RepObj.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPendingDisbursementMHCReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GetPendingDisbursementMHCReport", g_modName, True)
         End Try
     End Function
     ''' <summary>
@@ -345,7 +345,7 @@ Partial Public Class ClsReport2
             '-----------------------------------------------------------------------------------------------------------'
             Return RepObj.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCashierSummaryForControllerReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GetCashierSummaryForControllerReport", g_modName, True)
         End Try
     End Function
 

@@ -20,7 +20,7 @@ Partial Public Class clsReport3
     ''' Builds the bank profile report as one text column of fixed-width lines, each appended to
     ''' dtShow in section order, then binds it to the loaded template. Returns Nothing when the
     ''' template or a section helper fails, or when dtShow has no rows. blndata is set True only on
-    ''' success and False only when dtShow is empty. Any other exception leaves through VSTLError.
+    ''' success and False only when dtShow is empty. Any other exception leaves through LANVOVEXError.
     ''' </summary>
     Public Function GetBankProfile(ByRef blndata As Boolean, ByVal WorkingDate As Date, ByVal StDate As Date, ByVal Enddate As Date, ByVal mbranchcode As Integer, ByVal userid As String, ByVal terminalid As Integer) As ReportDocument
         Const SUBNAME As String = "GetBankProfile"
@@ -465,7 +465,7 @@ Partial Public Class clsReport3
             Call AddToLog(SUBNAME, sqlStr)
             dtBal = OpenDataTable(sqlStr, "", True)
             ' And evaluates both operands, so a Nothing table still reaches dtBal.Rows here and
-            ' raises an exception. The outer Catch then rethrows it through VSTLError. The same
+            ' raises an exception. The outer Catch then rethrows it through LANVOVEXError. The same
             ' applies to every later test written with And.
             If Not IsNothing(dtBal) And dtBal.Rows.Count > 0 Then
                 mrtnString = mrtnString + setStrVal((dtBal.Rows(0)("alloted")), 20, 0)
@@ -962,9 +962,9 @@ Partial Public Class clsReport3
             blndata = True
             Return mclsRep.m_Report
         Catch ex As Exception
-            ' Any failure in the body is rethrown as the exception VSTLError builds from ex,
+            ' Any failure in the body is rethrown as the exception LANVOVEXError builds from ex,
             ' SUBNAME and g_modName.
-            Throw VSTLError(ex, SUBNAME, g_modName, True)
+            Throw LANVOVEXError(ex, SUBNAME, g_modName, True)
         End Try
 
     End Function

@@ -122,9 +122,9 @@ Partial Public Class clsReport3
             blndata = True
             Return clsRepObj1.m_Report
         Catch exp As Exception
-            ' Errors are passed to VSTLError with this method's name and g_modName, and its result
+            ' Errors are passed to LANVOVEXError with this method's name and g_modName, and its result
             ' is thrown.
-            Throw VSTLError(exp, "GetNPASummary", g_modName, True)
+            Throw LANVOVEXError(exp, "GetNPASummary", g_modName, True)
         End Try
     End Function
 
@@ -230,7 +230,7 @@ Partial Public Class clsReport3
             blndata = True
             Return clsRepObj1.m_Report
         Catch exp As Exception
-            Throw VSTLError(exp, "GetNPACustList", g_modName, True)
+            Throw LANVOVEXError(exp, "GetNPACustList", g_modName, True)
         End Try
     End Function
 #End Region

@@ -210,8 +210,8 @@ Partial Public Class clsReport3
 
         Catch ex As Exception
             ' Any failure, including in query building or the data fetch, is rethrown wrapped by
-            ' VSTLError with the method and module names.
-            Throw VSTLError(ex, "GetMobileActivationReport", g_modName, True)
+            ' LANVOVEXError with the method and module names.
+            Throw LANVOVEXError(ex, "GetMobileActivationReport", g_modName, True)
 
         End Try
 
@@ -286,7 +286,7 @@ Partial Public Class clsReport3
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCustomerRiskCategoryReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GetCustomerRiskCategoryReport", g_modName, True)
 
         End Try
 
@@ -392,7 +392,7 @@ Partial Public Class clsReport3
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetVisaExpiryRegister", g_modName, True)
+            Throw LANVOVEXError(ex, "GetVisaExpiryRegister", g_modName, True)
 
         End Try
 

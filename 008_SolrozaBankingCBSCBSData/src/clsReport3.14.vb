@@ -160,9 +160,9 @@ Partial Public Class clsReport3
             blnData = True
             GetDraftSBMDtl = CallReport.m_Report
         Catch ex As Exception
-            ' Every failure leaves as the exception built by VSTLError, tagged with the
+            ' Every failure leaves as the exception built by LANVOVEXError, tagged with the
             ' function and module names.
-            Throw VSTLError(ex, "GetDraftSBMDtl", g_modName, True)
+            Throw LANVOVEXError(ex, "GetDraftSBMDtl", g_modName, True)
         End Try
     End Function
 
@@ -185,7 +185,7 @@ Partial Public Class clsReport3
             End If
         Catch ex As Exception
             dt = Nothing
-            Throw VSTLError(ex, "GetOnlyAcName", g_modName, True)
+            Throw LANVOVEXError(ex, "GetOnlyAcName", g_modName, True)
         End Try
     End Function
     ''' <summary>
@@ -248,7 +248,7 @@ Partial Public Class clsReport3
             blnData = True
             GetCPCSBiilsPending = CallReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCPCSBiilsPending", g_modName, True)
+            Throw LANVOVEXError(ex, "GetCPCSBiilsPending", g_modName, True)
         End Try
     End Function
 End Class

@@ -217,7 +217,7 @@ EventExitSub:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTranAsciiRep", g_modName, True)
+            Throw LANVOVEXError(ex, "GetTranAsciiRep", g_modName, True)
         Finally
 
             ' Runs on every path, including each nested mode-4 call, so the view and temp table
@@ -305,7 +305,7 @@ EventExitSub:
             GetTDSProjectionReport = objRptFile.m_Report
 
         Catch ex As System.Exception
-            Throw VSTLError(ex, "GetTDSProjectionReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GetTDSProjectionReport", g_modName, True)
         End Try
     End Function
 
@@ -374,7 +374,7 @@ EventExitSub:
             GetAcRejectReasonReg = objRptFile.m_Report
 
         Catch ex As System.Exception
-            Throw VSTLError(ex, "GetAcRejectReasonReg", g_modName, True)
+            Throw LANVOVEXError(ex, "GetAcRejectReasonReg", g_modName, True)
         End Try
 
 
@@ -464,7 +464,7 @@ EventExitSub:
             GetLockerOprStopMarkUnMarkReg = objRptFile.m_Report
 
         Catch ex As System.Exception
-            Throw VSTLError(ex, "GetLockerOprStopMarkUnMarkReg", g_modName, True)
+            Throw LANVOVEXError(ex, "GetLockerOprStopMarkUnMarkReg", g_modName, True)
         End Try
 
     End Function

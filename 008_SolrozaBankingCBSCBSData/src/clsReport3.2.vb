@@ -118,7 +118,7 @@ Partial Public Class clsReport3
 
                         If UCase(Code) <> "ALL" Then
                             ' NpaCodeForSQL throws for a non-numeric code. The exception reaches
-                            ' the Catch below and is rethrown through VSTLError.
+                            ' the Catch below and is rethrown through LANVOVEXError.
                             mSelectQuery = mSelectQuery & " And am.NPACode = " & NpaCodeForSQL(Code)
                         End If
 
@@ -767,7 +767,7 @@ Partial Public Class clsReport3
         Catch ex As Exception
 
             ' The exception is wrapped and rethrown, and the Finally block still runs.
-            Throw VSTLError(ex, "GetNpaReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GetNpaReport", g_modName, True)
 
         Finally
             ' The staging table is dropped here on every exit path, including exceptions and empty

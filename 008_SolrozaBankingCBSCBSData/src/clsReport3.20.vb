@@ -123,7 +123,7 @@ Partial Public Class clsReport3
             blnData = True
             Return rptObj.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetExcessCashLimit", g_modName, True)
+            Throw LANVOVEXError(ex, "GetExcessCashLimit", g_modName, True)
         End Try
     End Function
 
@@ -224,7 +224,7 @@ Partial Public Class clsReport3
             tbAcDetails = Nothing
             rptObj = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetEVBEFENBorrLimitDetails", g_modName, True)
+            Throw LANVOVEXError(ex, "GetEVBEFENBorrLimitDetails", g_modName, True)
         Finally
             strSQL = Nothing
         End Try
@@ -317,7 +317,7 @@ Partial Public Class clsReport3
             blnData = True
             Return rptObj.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GETDATEWISEOUTSTANDINGBALANCE", g_modName, True)
+            Throw LANVOVEXError(ex, "GETDATEWISEOUTSTANDINGBALANCE", g_modName, True)
         End Try
 
     End Function
@@ -363,7 +363,7 @@ Partial Public Class clsReport3
             blnData = True
             Return rptObj.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "getDemandSheetTermWiseP", g_modName, True)
+            Throw LANVOVEXError(ex, "getDemandSheetTermWiseP", g_modName, True)
         End Try
 
     End Function

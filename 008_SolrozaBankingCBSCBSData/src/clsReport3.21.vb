@@ -103,7 +103,7 @@ Partial Public Class clsReport3
 
                 ' The page header objects are found by name, and the title and user sit in section
                 ' 1 while the branch name sits in section 0. A renamed or moved object in the
-                ' template makes the cast fail, and the error is then wrapped by VSTLError.
+                ' template makes the cast fail, and the error is then wrapped by LANVOVEXError.
                 CType(oSysReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(1).ReportObjects("txtRepTitle"), TextObject).Text = mRepTitle
 
                 CType(oSysReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtBrname"), TextObject).Text = gStrRepHeader
@@ -116,7 +116,7 @@ Partial Public Class clsReport3
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "getGLPLRevaluation", g_modName, True)
+            Throw LANVOVEXError(ex, "getGLPLRevaluation", g_modName, True)
         End Try
 
     End Function
@@ -186,7 +186,7 @@ Partial Public Class clsReport3
             Return mDt
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFundsMgmtView", g_modName, True)
+            Throw LANVOVEXError(ex, "GetFundsMgmtView", g_modName, True)
         End Try
     End Function
 
@@ -208,7 +208,7 @@ Partial Public Class clsReport3
             ExecuteQuery(strSQL, False, 180)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateFundsMgmtValue", g_modName, True)
+            Throw LANVOVEXError(ex, "UpdateFundsMgmtValue", g_modName, True)
         End Try
     End Function
 

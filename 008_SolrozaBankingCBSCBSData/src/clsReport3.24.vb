@@ -42,7 +42,7 @@ Partial Public Class clsReport3
             Return clsCR.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAssetClassificationStat", g_modName, True)
+            Throw LANVOVEXError(ex, "GetAssetClassificationStat", g_modName, True)
         Finally
             If mdtData IsNot Nothing Then
                 mdtData.Clear()
@@ -127,7 +127,7 @@ Partial Public Class clsReport3
             Return clsCR.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "LoanInformation", g_modName, True)
+            Throw LANVOVEXError(ex, "LoanInformation", g_modName, True)
         Finally
             If mdtData IsNot Nothing Then
                 mdtData.Clear()

@@ -70,7 +70,7 @@ Partial Public Class clsReport3
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCallerAppointment", g_modName, True)
+            Throw LANVOVEXError(ex, "GetCallerAppointment", g_modName, True)
         End Try
 
     End Function
@@ -177,7 +177,7 @@ Partial Public Class clsReport3
             Return cr.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCallerAppointment", g_modName, True)
+            Throw LANVOVEXError(ex, "GetCallerAppointment", g_modName, True)
         End Try
 
     End Function
@@ -260,7 +260,7 @@ Partial Public Class clsReport3
                 Return cr.m_Report
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "ActionTakenWiseRep", g_modName, True)
+            Throw LANVOVEXError(ex, "ActionTakenWiseRep", g_modName, True)
         Finally
             If Not dt Is Nothing Then
                 dt.Clear()
@@ -387,7 +387,7 @@ Partial Public Class clsReport3
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "LoanInformation", g_modName, True)
+            Throw LANVOVEXError(ex, "LoanInformation", g_modName, True)
         Finally
             cr = Nothing
 

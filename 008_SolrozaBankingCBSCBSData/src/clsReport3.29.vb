@@ -139,7 +139,7 @@ Public Partial Class clsReport3
 
                End If
            Catch ex As Exception
-               Throw VSTLError(ex, "GetGeneralBudgetReport", g_modName, True)
+               Throw LANVOVEXError(ex, "GetGeneralBudgetReport", g_modName, True)
            End Try
        End Function
 #End Region
@@ -197,7 +197,7 @@ Public Partial Class clsReport3
 
 			End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetCustomerDocumentExpiryRegister", g_modName, True)
+			Throw LANVOVEXError(ex, "GetCustomerDocumentExpiryRegister", g_modName, True)
 		End Try
 	End Function
        ''' <summary>
@@ -312,7 +312,7 @@ Public Partial Class clsReport3
 
                End If
            Catch ex As Exception
-               Throw VSTLError(ex, "GetAadhaarMappingReport", g_modName, True)
+               Throw LANVOVEXError(ex, "GetAadhaarMappingReport", g_modName, True)
            End Try
        End Function
        ''' <summary>
@@ -410,7 +410,7 @@ Public Partial Class clsReport3
 
                End If
            Catch ex As Exception
-               Throw VSTLError(ex, "GetAadhaarPaymentReport", g_modName, True)
+               Throw LANVOVEXError(ex, "GetAadhaarPaymentReport", g_modName, True)
            End Try
        End Function
 

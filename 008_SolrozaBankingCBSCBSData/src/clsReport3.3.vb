@@ -330,7 +330,7 @@ Partial Public Class clsReport3
         Catch ex As Exception
             ' Wraps the error with the function and module name and rethrows it, so the caller
             ' sees the failure and no report is returned.
-            Throw VSTLError(ex, "rnpaCalculation", g_modName, True)
+            Throw LANVOVEXError(ex, "rnpaCalculation", g_modName, True)
         End Try
     End Function
 #End Region

@@ -142,9 +142,9 @@ Partial Public Class clsReport3
             End If
 
         Catch ex As Exception
-            ' Any failure, including a query error, reaches the caller wrapped by VSTLError. No
+            ' Any failure, including a query error, reaches the caller wrapped by LANVOVEXError. No
             ' partial result is returned.
-            Throw VSTLError(ex, "NpaQuery", g_modName, True)
+            Throw LANVOVEXError(ex, "NpaQuery", g_modName, True)
         End Try
 
     End Function
@@ -208,7 +208,7 @@ Partial Public Class clsReport3
                 End With
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "NpaQuery", g_modName, True)
+            Throw LANVOVEXError(ex, "NpaQuery", g_modName, True)
         End Try
     End Function
 
@@ -282,7 +282,7 @@ Partial Public Class clsReport3
                 Myreport.m_Report.Database.Tables(0).SetDataSource(dt)
                 With Myreport.m_Report
                     ' Unlike the other reports, there is no inner Try here, so a missing text
-                    ' object fails the whole call through VSTLError.
+                    ' object fails the whole call through LANVOVEXError.
                     CType(Myreport.m_Report.ReportDefinition.Areas("PageFooterArea1").Sections(0).ReportObjects("txtDate"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = Now.ToString("dd/MMM/yyyy hh:mm tt")
                     CType(Myreport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtuser"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = userid & "/" & terminalid
                     CType(Myreport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("Text1"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gStrRepHeader
@@ -338,7 +338,7 @@ Partial Public Class clsReport3
                 rNpaNewAc = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "rNpaNewAc", g_modName, True)
+            Throw LANVOVEXError(ex, "rNpaNewAc", g_modName, True)
         End Try
 
     End Function

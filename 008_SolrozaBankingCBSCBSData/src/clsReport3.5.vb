@@ -1277,7 +1277,7 @@ Partial Public Class clsReport3
         Catch ex As Exception
             ' Every failure, including a missing report object, is wrapped and rethrown. The
             ' caller gets an exception, not Nothing.
-            Throw VSTLError(ex, "getCustAlert", g_modName, True)
+            Throw LANVOVEXError(ex, "getCustAlert", g_modName, True)
         End Try
     End Function
 

@@ -1007,7 +1007,7 @@ Partial Public Class clsReport3
         Catch ex As Exception
             ' Any failure in the steps above is wrapped with the function and module name and
             ' thrown to the caller. No partial report is returned.
-            Throw VSTLError(ex, "GetBranchProfile", g_modName, True)
+            Throw LANVOVEXError(ex, "GetBranchProfile", g_modName, True)
         End Try
 
     End Function

@@ -54,7 +54,7 @@ Partial Public Class clsReport3
             StopPaySumm = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "StopPaySumm", "clsReport3", True)
+            Throw LANVOVEXError(ex, "StopPaySumm", "clsReport3", True)
         End Try
     End Function
     Private Function LimitSumm(ByVal rs As DataTable, ByVal stDate As Date, ByVal Enddate As Date, Optional ByVal BrCode As Integer = 0, Optional ByVal pCustNo As Integer = 0) As Boolean
@@ -158,7 +158,7 @@ Partial Public Class clsReport3
             LimitSumm = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "", "ClsReport3", True)
+            Throw LANVOVEXError(ex, "", "ClsReport3", True)
         End Try
     End Function
 
@@ -221,7 +221,7 @@ Partial Public Class clsReport3
             DDIssueSumm = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "DDIssueSumm", "clsReport3", True)
+            Throw LANVOVEXError(ex, "DDIssueSumm", "clsReport3", True)
         End Try
 
     End Function

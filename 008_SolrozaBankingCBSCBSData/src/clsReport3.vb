@@ -190,7 +190,7 @@ Partial Public Class clsReport3
             End If
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetLoanIntOdClassification", g_modName, True)
+            Throw LANVOVEXError(ex, "GetLoanIntOdClassification", g_modName, True)
         End Try
     End Function
 End Class

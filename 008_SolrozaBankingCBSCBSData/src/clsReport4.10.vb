@@ -214,7 +214,7 @@ Partial Public Class clsReport4
             blndata = True
             Return objCallReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "getTDReceiptStockReg", g_modName, True)
+            Throw LANVOVEXError(ex, "getTDReceiptStockReg", g_modName, True)
         End Try
     End Function
   

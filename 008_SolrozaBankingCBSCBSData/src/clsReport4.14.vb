@@ -508,7 +508,7 @@ Partial Public Class clsReport4
         Catch ex As Exception
             ' Errors are wrapped with the method and module name and thrown again, so callers
             ' never see a partly built report.
-            Throw VSTLError(ex, "GetFamilyRep", g_modName, True)
+            Throw LANVOVEXError(ex, "GetFamilyRep", g_modName, True)
         Finally
             ' This runs on every exit, including the early returns and the error path. The table
             ' name is empty only if the failure came before it was built.

@@ -59,9 +59,9 @@ Partial Public Class clsReport4
             Return gclsReport.m_Report
 
         Catch ex As Exception
-            ' VSTLError builds the exception that is thrown, tagged with the function and module
+            ' LANVOVEXError builds the exception that is thrown, tagged with the function and module
             ' name.
-            Throw VSTLError(ex, "GetStatmentTaxSumm", g_modName, True)
+            Throw LANVOVEXError(ex, "GetStatmentTaxSumm", g_modName, True)
         End Try
     End Function
 
@@ -87,7 +87,7 @@ Partial Public Class clsReport4
             End If
             Return gclsReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetHONPAAlert", g_modName, True)
+            Throw LANVOVEXError(ex, "GetHONPAAlert", g_modName, True)
         End Try
     End Function
 
@@ -208,7 +208,7 @@ Partial Public Class clsReport4
             blnData = True
             Return gclsReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetYearWiseOutStanding", g_modName, True)
+            Throw LANVOVEXError(ex, "GetYearWiseOutStanding", g_modName, True)
         End Try
     End Function
 #End Region
@@ -278,7 +278,7 @@ Partial Public Class clsReport4
             blnData = True
             Return gclsReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMonthlyStatementForCollection", g_modName, True)
+            Throw LANVOVEXError(ex, "GetMonthlyStatementForCollection", g_modName, True)
         End Try
     End Function
 #End Region
@@ -354,7 +354,7 @@ Partial Public Class clsReport4
             End If
             Return gclsReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPendingChargesReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GetPendingChargesReport", g_modName, True)
         Finally
             ' This runs on every exit, including the early Return Nothing and the rethrow.
             strSql.Length = 0
@@ -404,7 +404,7 @@ Partial Public Class clsReport4
 
             Return OpenDataTable(sSql, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetInterBranchTrasactionView", "", True)
+            Throw LANVOVEXError(ex, "GetInterBranchTrasactionView", "", True)
         End Try
     End Function
 
@@ -435,7 +435,7 @@ Partial Public Class clsReport4
 
             Return OpenDataTable(sSql, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetInterBranchTrasactionSubView", "", True)
+            Throw LANVOVEXError(ex, "GetInterBranchTrasactionSubView", "", True)
         End Try
     End Function
 
@@ -471,7 +471,7 @@ Partial Public Class clsReport4
 
             Return OpenDataTable(sSql, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetInterBranchTrasactionSubView", "", True)
+            Throw LANVOVEXError(ex, "GetInterBranchTrasactionSubView", "", True)
         End Try
     End Function
 #End Region

@@ -49,7 +49,7 @@ Partial Public Class clsReport4
 
             Return OpenDataTable(strSQL, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetInterBranchTrasactionOnUsSubRep", "", True)
+            Throw LANVOVEXError(ex, "GetInterBranchTrasactionOnUsSubRep", "", True)
         End Try
     End Function
 
@@ -129,7 +129,7 @@ Partial Public Class clsReport4
             End If
             Return obj.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNRIOCBTrnDtl", g_modName, True)
+            Throw LANVOVEXError(ex, "GetNRIOCBTrnDtl", g_modName, True)
         End Try
     End Function
 
@@ -187,7 +187,7 @@ Partial Public Class clsReport4
             End If
             Return obj.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNRIOCBTrnDtl", g_modName, True)
+            Throw LANVOVEXError(ex, "GetNRIOCBTrnDtl", g_modName, True)
         End Try
     End Function
 
@@ -299,7 +299,7 @@ Partial Public Class clsReport4
             End If
             Return obj.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSalaryBagEmpDtl", g_modName, True)
+            Throw LANVOVEXError(ex, "GetSalaryBagEmpDtl", g_modName, True)
         End Try
     End Function
 
@@ -314,7 +314,7 @@ Partial Public Class clsReport4
             blnHO = ExecuteScalar(_SQL, True)
             Return blnHO
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBranchType", g_modName, True)
+            Throw LANVOVEXError(ex, "GetBranchType", g_modName, True)
         End Try
     End Function
 

@@ -78,9 +78,9 @@ Partial Public Class clsReport4
                 Return c.m_Report
             End If
         Catch ex As Exception
-            ' Any failure is rethrown through VSTLError, tagged with the method and module name.
+            ' Any failure is rethrown through LANVOVEXError, tagged with the method and module name.
             ' This includes a header object name that the report file does not contain.
-            Throw VSTLError(ex, "GetDPClientRegister", g_modName, True)
+            Throw LANVOVEXError(ex, "GetDPClientRegister", g_modName, True)
         End Try
     End Function
 
@@ -95,7 +95,7 @@ Partial Public Class clsReport4
             strDataTable = OpenDataTable(strSql, "DPClientMaster", True)
             Return strDataTable
         Catch ex As Exception
-            Throw VSTLError(ex, "FillDPID", g_modName, True)
+            Throw LANVOVEXError(ex, "FillDPID", g_modName, True)
         End Try
     End Function
 
@@ -112,7 +112,7 @@ Partial Public Class clsReport4
             dbltmp = CDbl(ExecuteScalar(strSql, True))
             Return dbltmp
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFromClientID", g_modName, True)
+            Throw LANVOVEXError(ex, "GetFromClientID", g_modName, True)
         End Try
     End Function
 
@@ -123,7 +123,7 @@ Partial Public Class clsReport4
             dbltmp = CDbl(ExecuteScalar(strSql, True))
             Return dbltmp
         Catch ex As Exception
-            Throw VSTLError(ex, "GetToClientID", g_modName, True)
+            Throw LANVOVEXError(ex, "GetToClientID", g_modName, True)
         End Try
     End Function
 
@@ -169,7 +169,7 @@ Partial Public Class clsReport4
                 Return c.m_Report
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetClientwiseShareBalance", g_modName, True)
+            Throw LANVOVEXError(ex, "GetClientwiseShareBalance", g_modName, True)
         End Try
     End Function
 
@@ -238,7 +238,7 @@ Partial Public Class clsReport4
                 Return c.m_Report
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCurrencyExchange", g_modName, True)
+            Throw LANVOVEXError(ex, "GetCurrencyExchange", g_modName, True)
         End Try
     End Function
 
@@ -308,7 +308,7 @@ Partial Public Class clsReport4
                 Return c.m_Report
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCrossCurrencyVoucherReg", g_modName, True)
+            Throw LANVOVEXError(ex, "GetCrossCurrencyVoucherReg", g_modName, True)
         End Try
     End Function
 

@@ -73,7 +73,7 @@ Partial Public Class clsReport4
             blnData = True
             Return rptObj.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCommemorativeStockHo", g_modName, True)
+            Throw LANVOVEXError(ex, "GetCommemorativeStockHo", g_modName, True)
         End Try
     End Function
 
@@ -94,7 +94,7 @@ Partial Public Class clsReport4
             End If
             GetOrg = OpenDataTable(sqlstr, "OrganizationMaster", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOrg", g_modName, True)
+            Throw LANVOVEXError(ex, "GetOrg", g_modName, True)
         End Try
 
     End Function
@@ -137,7 +137,7 @@ Partial Public Class clsReport4
             blnData = True
             Return rptObj.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCrossCurrencyVoucherReg", g_modName, True)
+            Throw LANVOVEXError(ex, "GetCrossCurrencyVoucherReg", g_modName, True)
         End Try
     End Function
 
@@ -180,7 +180,7 @@ Partial Public Class clsReport4
             blnData = True
             Return rptObj.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCMSAgentPickupReg", g_modName, True)
+            Throw LANVOVEXError(ex, "GetCMSAgentPickupReg", g_modName, True)
         End Try
     End Function
 
@@ -239,7 +239,7 @@ Partial Public Class clsReport4
             blnData = True
             Return rptObj.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPDCReg", g_modName, True)
+            Throw LANVOVEXError(ex, "GetPDCReg", g_modName, True)
         End Try
     End Function
 

@@ -118,7 +118,7 @@ Partial Public Class clsReport4
         Catch ex As Exception
             ' The wrapped error is rethrown, so on failure blnData keeps whatever value the caller
             ' passed in.
-            Throw VSTLError(ex, "GetPartyStatement", g_modName, True)
+            Throw LANVOVEXError(ex, "GetPartyStatement", g_modName, True)
         End Try
     End Function
     Public Function GetCurrency() As DataTable
@@ -127,7 +127,7 @@ Partial Public Class clsReport4
             SQLStr = "select code,Name  from currency "
             Return OpenDataTable(SQLStr, "Auctionmaster", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCurrency", g_modName, True)
+            Throw LANVOVEXError(ex, "GetCurrency", g_modName, True)
         End Try
     End Function
     Public Function GetToCurrency() As DataTable
@@ -137,7 +137,7 @@ Partial Public Class clsReport4
             SQLStr = "select distinct CurrencyTo from Auctionmaster "
             Return OpenDataTable(SQLStr, "Auctionmaster", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetToCurrency", g_modName, True)
+            Throw LANVOVEXError(ex, "GetToCurrency", g_modName, True)
         End Try
     End Function
     Public Function GetAuctionDtl(ByRef blnData As Boolean, ByVal FromDate As Date, ByVal ToDate As Date, ByVal BuySell As Integer, _
@@ -206,7 +206,7 @@ Partial Public Class clsReport4
             Return objCallRpt.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPDCReg", g_modName, True)
+            Throw LANVOVEXError(ex, "GetPDCReg", g_modName, True)
         End Try
     End Function
     Public Function GetCourier() As DataTable
@@ -223,7 +223,7 @@ Partial Public Class clsReport4
 
             Return OpenDataTable(SQLStr, "CourierMaster", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUser", g_modName, True)
+            Throw LANVOVEXError(ex, "GetUser", g_modName, True)
         End Try
     End Function
     ''' <summary>
@@ -243,7 +243,7 @@ Partial Public Class clsReport4
 
             Return OpenDataTable(SQLStr, "cmscollagentmst", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOrg", g_modName, True)
+            Throw LANVOVEXError(ex, "GetOrg", g_modName, True)
         End Try
     End Function
     ''' <summary>
@@ -322,7 +322,7 @@ Partial Public Class clsReport4
             Return objCallRpt.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPDCReg", g_modName, True)
+            Throw LANVOVEXError(ex, "GetPDCReg", g_modName, True)
         End Try
     End Function
     Public Function GetCustomer() As DataTable
@@ -337,7 +337,7 @@ Partial Public Class clsReport4
             End If
             Return OpenDataTable(SQLStr, "customer", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCustomer", g_modName, True)
+            Throw LANVOVEXError(ex, "GetCustomer", g_modName, True)
         End Try
     End Function
     ''' <summary>
@@ -416,7 +416,7 @@ Partial Public Class clsReport4
             Return objCallRpt.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPDCReg", g_modName, True)
+            Throw LANVOVEXError(ex, "GetPDCReg", g_modName, True)
         End Try
     End Function
 End Class

@@ -195,7 +195,7 @@ Partial Public Class clsReport4
 			blnData = True
 			Return rptCallReport.m_Report
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetAuditQuery", g_modName, True)
+			Throw LANVOVEXError(ex, "GetAuditQuery", g_modName, True)
 		End Try
 	End Function
 	''' <summary>
@@ -332,7 +332,7 @@ Partial Public Class clsReport4
 			blnData = True
 			Return rptCallReport.m_Report
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetInspectionReport", g_modName, True)
+			Throw LANVOVEXError(ex, "GetInspectionReport", g_modName, True)
 		End Try
 	End Function
 

@@ -141,7 +141,7 @@ Partial Public Class clsReport4
         Catch ex As Exception
             ' The exception is wrapped with the method name and always rethrown. No report is
             ' returned on failure.
-            Throw VSTLError(ex, "GetSupplementryAcVsClosingBal", g_modName, True)
+            Throw LANVOVEXError(ex, "GetSupplementryAcVsClosingBal", g_modName, True)
         End Try
     End Function
 
@@ -162,7 +162,7 @@ Partial Public Class clsReport4
             ' to a selection list.
             GetACLoanType = OpenDataTable(SQLstr, "AccountType", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOrg", g_modName, True)
+            Throw LANVOVEXError(ex, "GetOrg", g_modName, True)
         End Try
     End Function
 
@@ -213,7 +213,7 @@ Partial Public Class clsReport4
             blnData = True
             GetLoanRebateAppReport = aReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLoanRebateAppReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GetLoanRebateAppReport", g_modName, True)
         End Try
     End Function
 
@@ -255,7 +255,7 @@ Partial Public Class clsReport4
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetGoldStockGainLoss", g_modName, True)
+            Throw LANVOVEXError(ex, "GetGoldStockGainLoss", g_modName, True)
         End Try
     End Function
 

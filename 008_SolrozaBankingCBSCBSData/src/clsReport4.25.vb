@@ -162,7 +162,7 @@ Partial Public Class clsReport4
             Return rList.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetInspectionReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GetInspectionReport", g_modName, True)
         End Try
 
     End Function
@@ -180,7 +180,7 @@ Partial Public Class clsReport4
             dtSec = OpenDataTable(strSql, "SecurityNature", True)
             Return dtSec
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSecurityNature", g_modName, True)
+            Throw LANVOVEXError(ex, "GetSecurityNature", g_modName, True)
         End Try
     End Function
 
@@ -340,7 +340,7 @@ Partial Public Class clsReport4
             Return rList.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetGoldStockGainLoss", g_modName, True)
+            Throw LANVOVEXError(ex, "GetGoldStockGainLoss", g_modName, True)
         End Try
     End Function
 

@@ -292,7 +292,7 @@ Partial Public Class clsReport4
 
             Return objCallRpt.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, mstrMethodName, g_modName, True)
+            Throw LANVOVEXError(ex, mstrMethodName, g_modName, True)
         Finally
             ' Runs on every exit, including the early Return Nothing paths and exceptions, so a
             ' per-terminal table never outlives the call.

@@ -90,7 +90,7 @@ Partial Public Class clsReport4
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetChargesWithZeroBal", g_modName, True)
+            Throw LANVOVEXError(ex, "GetChargesWithZeroBal", g_modName, True)
         End Try
     End Function
     ''' <summary>
@@ -124,7 +124,7 @@ Partial Public Class clsReport4
                 Return m_Report.m_Report
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetHOVaultBalanceView", g_modName, True)
+            Throw LANVOVEXError(ex, "GetHOVaultBalanceView", g_modName, True)
         End Try
     End Function
     ''' <summary>
@@ -159,7 +159,7 @@ Partial Public Class clsReport4
                 Return m_Report.m_Report
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetHOVaultBalanceView", g_modName, True)
+            Throw LANVOVEXError(ex, "GetHOVaultBalanceView", g_modName, True)
         End Try
     End Function
     ''' <summary>
@@ -261,7 +261,7 @@ Partial Public Class clsReport4
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetInvalidCheques", g_modName, True)
+            Throw LANVOVEXError(ex, "GetInvalidCheques", g_modName, True)
         End Try
     End Function
     ''' <summary>
@@ -274,7 +274,7 @@ Partial Public Class clsReport4
             str = "select code,AlphaCode as Name from accounttype where basetype in(2,3,4,5) order by code"
             Return Me.OpenDataTable(str, "accounttype", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcType", g_modName, True)
+            Throw LANVOVEXError(ex, "GetAcType", g_modName, True)
         End Try
     End Function
     ''' <summary>
@@ -287,7 +287,7 @@ Partial Public Class clsReport4
             str = "select code,AlphaCode as Name from accounttype where basetype in(2,3,4,5) and code>=" & id & " order by code "
             Return Me.OpenDataTable(str, "accounttype", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcType", g_modName, True)
+            Throw LANVOVEXError(ex, "GetAcType", g_modName, True)
         End Try
     End Function
     Public Function GetFromUser() As DataTable
@@ -296,7 +296,7 @@ Partial Public Class clsReport4
             str = "select code,alphacode as Name from users order by code"
             Return Me.OpenDataTable(str, "OrganizationMaster", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOrg", g_modName, True)
+            Throw LANVOVEXError(ex, "GetOrg", g_modName, True)
         End Try
     End Function
     ''' <summary>
@@ -309,7 +309,7 @@ Partial Public Class clsReport4
             str = "select code,alphacode as Name from users where code >=" & id & " order by code"
             Return Me.OpenDataTable(str, "OrganizationMaster", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOrg", g_modName, True)
+            Throw LANVOVEXError(ex, "GetOrg", g_modName, True)
         End Try
     End Function
     ''' <summary>
@@ -371,7 +371,7 @@ Partial Public Class clsReport4
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUSerHistory", g_modName, True)
+            Throw LANVOVEXError(ex, "GetUSerHistory", g_modName, True)
         End Try
     End Function
     ''' <summary>
@@ -518,7 +518,7 @@ Partial Public Class clsReport4
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTrnApproval", g_modName, True)
+            Throw LANVOVEXError(ex, "GetTrnApproval", g_modName, True)
         End Try
     End Function
 

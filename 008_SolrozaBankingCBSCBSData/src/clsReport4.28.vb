@@ -113,7 +113,7 @@ Partial Public Class clsReport4
             blnData = True
             Return objCallReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUserLastLoggingRep", g_modName, True)
+            Throw LANVOVEXError(ex, "GetUserLastLoggingRep", g_modName, True)
         End Try
     End Function
     ''' <summary>
@@ -132,7 +132,7 @@ Partial Public Class clsReport4
             End If
             dtDetail = OpenDataTable(SQLStr, "accounts", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFAcNo", g_modName, True)
+            Throw LANVOVEXError(ex, "GetFAcNo", g_modName, True)
         End Try
         Return dtDetail
     End Function
@@ -151,7 +151,7 @@ Partial Public Class clsReport4
             End If
             dtDetail = OpenDataTable(SQLStr, "accounts", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTAcNo", g_modName, True)
+            Throw LANVOVEXError(ex, "GetTAcNo", g_modName, True)
         End Try
         Return dtDetail
     End Function
@@ -170,7 +170,7 @@ Partial Public Class clsReport4
             End If
             dtDetail = OpenDataTable(SQLStr, "accounts", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFAcNo", g_modName, True)
+            Throw LANVOVEXError(ex, "GetFAcNo", g_modName, True)
         End Try
         Return dtDetail
     End Function
@@ -189,7 +189,7 @@ Partial Public Class clsReport4
             End If
             dtDetail = OpenDataTable(SQLStr, "accounts", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTAcNo", g_modName, True)
+            Throw LANVOVEXError(ex, "GetTAcNo", g_modName, True)
         End Try
         Return dtDetail
     End Function
@@ -255,7 +255,7 @@ Partial Public Class clsReport4
             blnData = True
             Return objCallReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetParticularChgLog", g_modName, True)
+            Throw LANVOVEXError(ex, "GetParticularChgLog", g_modName, True)
         End Try
     End Function
     ''' <summary>
@@ -310,7 +310,7 @@ Partial Public Class clsReport4
             blnData = True
             Return objCallReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCapitalNotesTranDt", g_modName, True)
+            Throw LANVOVEXError(ex, "GetCapitalNotesTranDt", g_modName, True)
         End Try
     End Function
 
@@ -420,7 +420,7 @@ Partial Public Class clsReport4
             blnData = True
             Return objCallReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAuctionResult", g_modName, True)
+            Throw LANVOVEXError(ex, "GetAuctionResult", g_modName, True)
         End Try
     End Function
 
@@ -434,7 +434,7 @@ Partial Public Class clsReport4
             SQLStr = "select code,shortname from currency"
             dtCurrency = OpenDataTable(SQLStr, "currency", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCurrency", g_modName, True)
+            Throw LANVOVEXError(ex, "GetCurrency", g_modName, True)
         End Try
         Return dtCurrency
     End Function

@@ -90,7 +90,7 @@ Partial Public Class clsReport4
             Return Nothing
         Catch ex As Exception
             ' Any error is wrapped with this method's name and module and rethrown to the caller.
-            Throw VSTLError(ex, "GetTempInActiveAcList", g_modName, True)
+            Throw LANVOVEXError(ex, "GetTempInActiveAcList", g_modName, True)
         End Try
     End Function
 
@@ -137,7 +137,7 @@ Partial Public Class clsReport4
             blndata = False
             Return Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFrozenLimitRegister", g_modName, True)
+            Throw LANVOVEXError(ex, "GetFrozenLimitRegister", g_modName, True)
         End Try
        
     End Function
@@ -184,7 +184,7 @@ Partial Public Class clsReport4
             blndata = True
             Return mCallReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFlexiActivation", g_modName, True)
+            Throw LANVOVEXError(ex, "GetFlexiActivation", g_modName, True)
         End Try
     End Function
 

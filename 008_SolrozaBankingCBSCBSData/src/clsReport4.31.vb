@@ -287,7 +287,7 @@ Partial Public Class clsReport4
 
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBudgetYearwise", g_modName, True)
+            Throw LANVOVEXError(ex, "GetBudgetYearwise", g_modName, True)
         End Try
 
     End Function
@@ -348,7 +348,7 @@ Partial Public Class clsReport4
 
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCPCSIntProvision", g_modName, True)
+            Throw LANVOVEXError(ex, "GetCPCSIntProvision", g_modName, True)
         End Try
 
     End Function
@@ -383,7 +383,7 @@ Partial Public Class clsReport4
 
     ''' <summary>
     ''' Returns code and Descr from UtilServiceType in a table of that name. Errors are wrapped by
-    ''' VSTLError and rethrown.
+    ''' LANVOVEXError and rethrown.
     ''' </summary>
     Public Function GetServiceType() As DataTable
         Dim objbycalcadvint As New DataTable
@@ -395,7 +395,7 @@ Partial Public Class clsReport4
             Dim strsql As String = "select code,Descr from UtilServiceType"
             objbycalcadvint = OpenDataTable(strsql, "UtilServiceType", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetServiceType", g_modName, True)
+            Throw LANVOVEXError(ex, "GetServiceType", g_modName, True)
         End Try
         Return objbycalcadvint
     End Function

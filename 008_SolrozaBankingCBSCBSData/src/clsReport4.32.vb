@@ -300,7 +300,7 @@ Partial Public Class clsReport4
 
                 Dim objTextObj As TextObject
                 ' Text objects are looked up by name in the first section of area 1. Renaming one
-                ' in the template raises an error here, which is rethrown through VSTLError.
+                ' in the template raises an error here, which is rethrown through LANVOVEXError.
                 objTextObj = m_ClsOraCallReport.m_Report.ReportDefinition.Areas(1).Sections(0).ReportObjects("txtbk")
                 objTextObj.Text = gStrRepHeader
                 objTextObj = m_ClsOraCallReport.m_Report.ReportDefinition.Areas(1).Sections(0).ReportObjects("txtuser")
@@ -317,7 +317,7 @@ Partial Public Class clsReport4
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetGEBReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GetGEBReport", g_modName, True)
         Finally
             ' This runs on every exit, including exceptions, so a work table created in case 2 is
             ' not left in the database. In case 1 strCreateTable is never set, so nothing is
@@ -354,7 +354,7 @@ Partial Public Class clsReport4
             & " Order By A.Acno"
             Return OpenDataTable(strSql, "Accounts", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOwnBranchAC", g_modName, True)
+            Throw LANVOVEXError(ex, "GetOwnBranchAC", g_modName, True)
         End Try
 
     End Function
@@ -377,7 +377,7 @@ Partial Public Class clsReport4
             End If
             Return OpenDataTable(strSql, "ConstituentBank", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBankAC", g_modName, True)
+            Throw LANVOVEXError(ex, "GetBankAC", g_modName, True)
         End Try
 
     End Function

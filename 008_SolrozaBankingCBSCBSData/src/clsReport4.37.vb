@@ -6,7 +6,7 @@ Imports CrystalDecisions
 Imports CrystalDecisions.Shared
 Imports CrystalDecisions.CrystalReports
 Imports CrystalDecisions.CrystalReports.Engine
-Imports Solroza.Banking.CBS.CBSBasic.basGen
+Imports Solroza.Banking.CBS.CBSData.basGen
 Imports Solroza.Banking.CBS.Enums.EnumClass
 Imports Solroza.Banking.CBS.CBSData.gTran
 Imports System.Data.OracleClient
@@ -134,9 +134,9 @@ Partial Public Class clsReport4
             Return crd.m_Report
 
         Catch ex As Exception
-            ' Every failure is wrapped by VSTLError with this method's name and rethrown, so
+            ' Every failure is wrapped by LANVOVEXError with this method's name and rethrown, so
             ' callers never receive a partly built report.
-            Throw VSTLError(ex, "GetLastInspectionRegLocationWise", g_modName, True)
+            Throw LANVOVEXError(ex, "GetLastInspectionRegLocationWise", g_modName, True)
         End Try
     End Function
 

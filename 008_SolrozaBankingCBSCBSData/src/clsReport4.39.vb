@@ -67,7 +67,7 @@ Partial Public Class clsReport4
             blnData = True
             Return clsCallReportObj.m_Report
         Catch exp As Exception
-            Throw VSTLError(exp, "GetCreditCashReg", g_modName, True)
+            Throw LANVOVEXError(exp, "GetCreditCashReg", g_modName, True)
         End Try
     End Function
 
@@ -95,7 +95,7 @@ Partial Public Class clsReport4
 
             Return dtTemp
         Catch exp As Exception
-            Throw VSTLError(exp, "GetSecNature", g_modName, True)
+            Throw LANVOVEXError(exp, "GetSecNature", g_modName, True)
         End Try
     End Function
 End Class

@@ -234,7 +234,7 @@ Partial Public Class clsReport4
             GetSuretyReport = objReport.m_Report
         Catch ex As Exception
             ' Every other failure is rethrown, wrapped with the method and module name.
-            Throw VSTLError(ex, "GetSuretyReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GetSuretyReport", g_modName, True)
         End Try
     End Function
     ''' <summary>
@@ -294,7 +294,7 @@ Partial Public Class clsReport4
             blnDataChk = True
             getNRIRegister = objReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNRIRegister", g_modName, True)
+            Throw LANVOVEXError(ex, "GetNRIRegister", g_modName, True)
         End Try
     End Function
     ''' <summary>
@@ -434,7 +434,7 @@ Partial Public Class clsReport4
             blndata = True
             GetFDODActivation = objReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFDODActivation", g_modName, True)
+            Throw LANVOVEXError(ex, "GetFDODActivation", g_modName, True)
         Finally
             whereclause = Nothing
         End Try

@@ -71,7 +71,7 @@ Partial Public Class clsReport4
             Return objCallRpt.m_Report
         Catch ex As Exception
             ' All errors are rethrown wrapped with the method and module name.
-            Throw basGen.VSTLError(ex, "GetPeriodWiseSanctionRep", g_modName, True)
+            Throw basGen.LANVOVEXError(ex, "GetPeriodWiseSanctionRep", g_modName, True)
         End Try
     End Function
 
@@ -162,7 +162,7 @@ Partial Public Class clsReport4
             Loop
             Return decTotal
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "FindProduct", g_modName, True)
+            Throw basGen.LANVOVEXError(ex, "FindProduct", g_modName, True)
         End Try
     End Function
 
@@ -343,7 +343,7 @@ Partial Public Class clsReport4
             blnData = True
             Return objCallRpt.m_Report
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetTodayOprAcBal", g_modName, True)
+            Throw basGen.LANVOVEXError(ex, "GetTodayOprAcBal", g_modName, True)
         Finally
             sb = Nothing
         End Try
@@ -378,7 +378,7 @@ Partial Public Class clsReport4
             blnData = True
             Return objCallRpt.m_Report
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetCleringTransaction", g_modName, True)
+            Throw basGen.LANVOVEXError(ex, "GetCleringTransaction", g_modName, True)
         End Try
     End Function
 

@@ -78,7 +78,7 @@ Partial Public Class clsReport4
                 Return mRep.m_Report
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GeneralSummary", g_modName, True)
+            Throw LANVOVEXError(ex, "GeneralSummary", g_modName, True)
         End Try
     End Function
 
@@ -223,7 +223,7 @@ Partial Public Class clsReport4
             blnData = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetEnquiryMemo", g_modName, True)
+            Throw LANVOVEXError(ex, "GetEnquiryMemo", g_modName, True)
         End Try
         Return mRep.m_Report
     End Function

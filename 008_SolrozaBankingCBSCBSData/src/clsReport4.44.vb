@@ -17,7 +17,7 @@ Partial Public Class clsReport4
                 Return OpenDataTable("select distinct regionyear from  regiondatemst order by regionyear", "", True)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "getRegionYearList()", g_modName, True)
+            Throw LANVOVEXError(ex, "getRegionYearList()", g_modName, True)
         End Try
     End Function
 
@@ -123,7 +123,7 @@ Partial Public Class clsReport4
             Return report.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Borrower", g_modName, True)
+            Throw LANVOVEXError(ex, "Borrower", g_modName, True)
         End Try
 
     End Function

@@ -247,7 +247,7 @@ Partial Public Class clsReport4
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "getInterestRegister", g_modName, True)
+            Throw LANVOVEXError(ex, "getInterestRegister", g_modName, True)
 
         Finally
 

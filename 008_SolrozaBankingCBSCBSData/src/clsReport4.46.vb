@@ -95,8 +95,8 @@ Partial Public Class clsReport4
             End If
 
         Catch ex As Exception
-            ' Every failure is rethrown through VSTLError with the method name and module name.
-            Throw (VSTLError(ex, "GetMaxDebitBal", g_modName, True))
+            ' Every failure is rethrown through LANVOVEXError with the method name and module name.
+            Throw (LANVOVEXError(ex, "GetMaxDebitBal", g_modName, True))
         End Try
     End Function
 
@@ -145,7 +145,7 @@ Partial Public Class clsReport4
             End If
 
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetPartyStatementDatewise", g_modName, True))
+            Throw (LANVOVEXError(ex, "GetPartyStatementDatewise", g_modName, True))
         End Try
     End Function
 
@@ -165,7 +165,7 @@ Partial Public Class clsReport4
             End If
             FillLocationDropDownList = dt
         Catch ex As Exception
-            Throw (VSTLError(ex, "FillLocationDropDownList", g_modName, True))
+            Throw (LANVOVEXError(ex, "FillLocationDropDownList", g_modName, True))
         End Try
     End Function
 
@@ -237,7 +237,7 @@ Partial Public Class clsReport4
             End If
 
         Catch ex As Exception
-            Throw (VSTLError(ex, "GeneralSummary", g_modName, True))
+            Throw (LANVOVEXError(ex, "GeneralSummary", g_modName, True))
         End Try
     End Function
 
@@ -283,7 +283,7 @@ Partial Public Class clsReport4
             End If
 
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetBackUpDetails", g_modName, True))
+            Throw (LANVOVEXError(ex, "GetBackUpDetails", g_modName, True))
         End Try
     End Function
 
@@ -329,7 +329,7 @@ Partial Public Class clsReport4
             End If
 
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetClgBankwiseTotalData", g_modName, True))
+            Throw (LANVOVEXError(ex, "GetClgBankwiseTotalData", g_modName, True))
         End Try
     End Function
 
@@ -376,7 +376,7 @@ Partial Public Class clsReport4
             End If
 
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetClgBankwiseListingData", g_modName, True))
+            Throw (LANVOVEXError(ex, "GetClgBankwiseListingData", g_modName, True))
         End Try
     End Function
 
@@ -434,7 +434,7 @@ Partial Public Class clsReport4
             End If
 
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetClgBankwiseListingData", g_modName, True))
+            Throw (LANVOVEXError(ex, "GetClgBankwiseListingData", g_modName, True))
         End Try
     End Function
 

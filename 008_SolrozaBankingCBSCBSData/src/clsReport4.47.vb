@@ -193,7 +193,7 @@ Partial Public Class clsReport4
 
             With mclsCallReport
                 ' These object names must exist in the PageHeaderArea1 section of report 10139. A
-                ' missing name throws here, and the exception is rethrown through VSTLError.
+                ' missing name throws here, and the exception is rethrown through LANVOVEXError.
                 CType(.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("Text14"), TextObject).Text = STitle
                 CType(.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("text13"), TextObject).Text = gStrRepHeader
                 CType(.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtAcTYpe"), TextObject).Text = " Ac Type : " & mSelAcTypeName
@@ -206,8 +206,8 @@ Partial Public Class clsReport4
             Return mclsCallReport.m_Report
 
         Catch ex As Exception
-            ' Every failure leaves through VSTLError, tagged with the method name and g_modName.
-            Throw VSTLError(ex, "GetDayWiseBal", g_modName, True)
+            ' Every failure leaves through LANVOVEXError, tagged with the method name and g_modName.
+            Throw LANVOVEXError(ex, "GetDayWiseBal", g_modName, True)
 
         End Try
     End Function
@@ -230,7 +230,7 @@ Partial Public Class clsReport4
             dt.Columns.Add(New System.Data.DataColumn("Amount", GetType(System.Double)))
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, "getTablePeriodWiseDeposit", g_modName, True)
+            Throw LANVOVEXError(ex, "getTablePeriodWiseDeposit", g_modName, True)
         End Try
     End Function
     ''' <summary>
@@ -256,7 +256,7 @@ Partial Public Class clsReport4
             ' decimal separator, whatever the culture.
             Return CType(Val(ExecuteScalar(sql, True)), Double)
         Catch ex As Exception
-            Throw VSTLError(ex, "getTablePeriodWiseDeposit", g_modName, True)
+            Throw LANVOVEXError(ex, "getTablePeriodWiseDeposit", g_modName, True)
         End Try
     End Function
 

@@ -56,7 +56,7 @@ Partial Public Class clsReport4
         Catch ex As Exception 'exception
             ' The wrapped exception is rethrown, so the caller gets no report and blnData stays
             ' unchanged.
-            Throw VSTLError(ex, "GetFreezeAccounts", g_modName, True)
+            Throw LANVOVEXError(ex, "GetFreezeAccounts", g_modName, True)
         Finally 'finally blocks used for clearing object items
             ' Finally runs on Exit Function as well as on an error.
             tb1 = Nothing 'Blank values are initialized
@@ -147,7 +147,7 @@ Partial Public Class clsReport4
             SecurityInsurance = objReplib1.m_Report 'value assigned
             Return SecurityInsurance
         Catch ex As Exception 'exception handling
-            Throw VSTLError(ex, "SecurityInsurance", g_modName, True) 'error function is called here
+            Throw LANVOVEXError(ex, "SecurityInsurance", g_modName, True) 'error function is called here
         Finally 'finally block
             tb1 = Nothing 'table set to NULL
             objHeader = Nothing
@@ -327,7 +327,7 @@ Partial Public Class clsReport4
             blndata = True 'set the value here
             GetInWardReturn = objReplib1.m_Report
         Catch ex As Exception 'exception handling is done here
-            Throw VSTLError(ex, "GetInWardReturn", g_modName, True) 'error log function is called here
+            Throw LANVOVEXError(ex, "GetInWardReturn", g_modName, True) 'error log function is called here
         Finally 'finally block
             ' A false blndata here means either the result was empty or an exception struck before
             ' success when the caller passed False, so the report document is released rather than

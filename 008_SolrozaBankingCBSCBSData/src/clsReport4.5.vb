@@ -86,7 +86,7 @@ Partial Public Class clsReport4
             End If
             GetFDLoanIntTally = clsCallReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFDLoanIntTally", g_modName, True)
+            Throw LANVOVEXError(ex, "GetFDLoanIntTally", g_modName, True)
         End Try
     End Function
 
@@ -108,7 +108,7 @@ Partial Public Class clsReport4
             End If
             clsCallReport.m_Report.Database.Tables(0).SetDataSource(CType(mMainrs, DataTable))
             ' These assignments are not wrapped in their own Try, so a missing text object makes
-            ' the whole call fail through VSTLError.
+            ' the whole call fail through LANVOVEXError.
             CType(clsCallReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtbrname"), TextObject).Text = gStrRepHeader
             CType(clsCallReport.m_Report.ReportDefinition.Areas("PageFooterArea1").Sections(0).ReportObjects("txtSysdate"), TextObject).Text = "System Date : " & mWorkingDate.ToString("dd/MM/yyyy") & " " & TimeOfDay.ToString("HH:mm")
             CType(clsCallReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtRepTitle"), TextObject).Text = "Interest Details of A/c With Zero Balance for Date " & varStDate.ToString("dd/MM/yyyy") & " To " & varEnDate.ToString("dd/MM/yyyy") & _
@@ -116,7 +116,7 @@ Partial Public Class clsReport4
             CType(clsCallReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtUserId"), TextObject).Text = "UserID : " & UserID & " / " & TerminalId
             GetIntAcWithZeroBal = clsCallReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetIntAcWithZeroBal", g_modName, True)
+            Throw LANVOVEXError(ex, "GetIntAcWithZeroBal", g_modName, True)
         End Try
     End Function
 
@@ -174,7 +174,7 @@ Partial Public Class clsReport4
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCustShareDetReg", g_modName, True)
+            Throw LANVOVEXError(ex, "GetCustShareDetReg", g_modName, True)
         End Try
     End Function
 
@@ -253,7 +253,7 @@ Partial Public Class clsReport4
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InOperativeRowHead", g_modName, True)
+            Throw LANVOVEXError(ex, "InOperativeRowHead", g_modName, True)
         End Try
 
     End Function

@@ -139,7 +139,7 @@ Partial Public Class clsReport4
             Else
 
                 ' Report objects are found by name in the template. Renaming one in the template
-                ' throws here, and that error is passed on through VSTLError.
+                ' throws here, and that error is passed on through LANVOVEXError.
                 CType(Rpt.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtRepTitle"),  _
                             CrystalDecisions.CrystalReports.Engine.TextObject).Text = " Outstanding Report Of Individual,Firm Or Company "
                 CType(Rpt.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtBankName"),  _
@@ -158,7 +158,7 @@ Partial Public Class clsReport4
         Catch ex As Exception
             ' The method name and g_modName are attached so the raised error identifies where it
             ' came from.
-            Throw VSTLError(ex, "GetRepOutStandingIndi  ", g_modName, True)
+            Throw LANVOVEXError(ex, "GetRepOutStandingIndi  ", g_modName, True)
         End Try
     End Function
     ''' <summary>
@@ -283,7 +283,7 @@ Partial Public Class clsReport4
                 GetNRBLoanRepayStat = Rpt.m_Report
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNRBLoanRepayStat", g_modName, True)
+            Throw LANVOVEXError(ex, "GetNRBLoanRepayStat", g_modName, True)
         End Try
     End Function
     ''' <summary>
@@ -415,7 +415,7 @@ Partial Public Class clsReport4
             GetDailyAgentWiseBal = Rpt.m_Report
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDailyAgentWiseBal", g_modName, True)
+            Throw LANVOVEXError(ex, "GetDailyAgentWiseBal", g_modName, True)
         Finally
             sqls = Nothing
         End Try

@@ -77,7 +77,7 @@ Partial Public Class clsReport4
 		
 			Exit Function
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetScroll", g_modName, True)
+			Throw LANVOVEXError(ex, "GetScroll", g_modName, True)
 		Finally
 			Rep = Nothing
 		End Try
@@ -157,7 +157,7 @@ Partial Public Class clsReport4
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCurBalance", g_modName, True)
+            Throw LANVOVEXError(ex, "GetCurBalance", g_modName, True)
         End Try
 
     End Function

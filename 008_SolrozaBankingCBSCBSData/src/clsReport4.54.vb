@@ -72,7 +72,7 @@ Partial Public Class clsReport4 : Inherits clsCommon
             blnData = True
             Return mCallReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSqlQueryListData", g_modName, True)
+            Throw LANVOVEXError(ex, "GetSqlQueryListData", g_modName, True)
         End Try
 
     End Function
@@ -147,7 +147,7 @@ Partial Public Class clsReport4 : Inherits clsCommon
             Return report.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLoanOverDueSlabWise", g_modName, True)
+            Throw LANVOVEXError(ex, "GetLoanOverDueSlabWise", g_modName, True)
         Finally
             SQL = Nothing
         End Try
@@ -240,7 +240,7 @@ Partial Public Class clsReport4 : Inherits clsCommon
             blnData = True
             Return report.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLoanInformation", g_modName, True)
+            Throw LANVOVEXError(ex, "GetLoanInformation", g_modName, True)
         End Try
 
     End Function
@@ -259,7 +259,7 @@ Partial Public Class clsReport4 : Inherits clsCommon
             End If
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, "FillLocationDropDownList", g_modName, True)
+            Throw LANVOVEXError(ex, "FillLocationDropDownList", g_modName, True)
         End Try
     End Function
 
@@ -276,7 +276,7 @@ Partial Public Class clsReport4 : Inherits clsCommon
             End If
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, "FillDirectorDropDownList", g_modName, True)
+            Throw LANVOVEXError(ex, "FillDirectorDropDownList", g_modName, True)
         End Try
     End Function
 
@@ -293,7 +293,7 @@ Partial Public Class clsReport4 : Inherits clsCommon
             End If
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, "FillSanctionbyWiseDropDownList", g_modName, True)
+            Throw LANVOVEXError(ex, "FillSanctionbyWiseDropDownList", g_modName, True)
         End Try
     End Function
 

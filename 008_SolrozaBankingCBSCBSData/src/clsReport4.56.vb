@@ -255,7 +255,7 @@ Partial Public Class clsReport4
             clsRpt = Nothing
         Catch ex As Exception
             ' Errors are wrapped and rethrown under the name GETAreaWiseInTroDucerWise.
-            Throw VSTLError(ex, "GETAreaWiseInTroDucerWise", g_modName, True)
+            Throw LANVOVEXError(ex, "GETAreaWiseInTroDucerWise", g_modName, True)
         End Try
 ErrPart:
     End Function
@@ -272,7 +272,7 @@ ErrPart:
         Try
             If (clsRpt.GetReport(REPORT_HEADER.OutWardClearingVoucher, EnumClass.RptFileTypeEnum.DotMatrix, True) = True) Then
                 ' Header objects are looked up by name in the first section of PageHeaderArea1. A
-                ' missing name throws and is rethrown through VSTLError, unlike the swallowed
+                ' missing name throws and is rethrown through LANVOVEXError, unlike the swallowed
                 ' lookups in the other report.
                 CType(clsRpt.m_Report.ReportDefinition.Areas.Item("PageHeaderArea1").Sections(0).ReportObjects.Item("Text14"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = StrTitle
                 CType(clsRpt.m_Report.ReportDefinition.Areas.Item("PageHeaderArea1").Sections(0).ReportObjects.Item("text13"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gStrRepHeader
@@ -288,7 +288,7 @@ ErrPart:
             blnData = True
             GetIWOWClearingData = clsRpt.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetIWOWClearingData", g_modName, True)
+            Throw LANVOVEXError(ex, "GetIWOWClearingData", g_modName, True)
         End Try
 ErrPart:
     End Function

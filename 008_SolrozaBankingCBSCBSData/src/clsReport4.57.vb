@@ -115,9 +115,9 @@ Partial Public Class clsReport4
             DtblData = Nothing
             Rep = Nothing
         Catch Ex As Exception
-            ' Every failure leaves through VSTLError, tagged with the function name and
+            ' Every failure leaves through LANVOVEXError, tagged with the function name and
             ' g_modName.
-            Throw VSTLError(Ex, "GetNPARecoveryData", g_modName, True)
+            Throw LANVOVEXError(Ex, "GetNPARecoveryData", g_modName, True)
         End Try
 
     End Function
@@ -261,7 +261,7 @@ Partial Public Class clsReport4
             DtblData = Nothing
             Rep = Nothing
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetLoanInformationSummary", g_modName, True)
+            Throw LANVOVEXError(Ex, "GetLoanInformationSummary", g_modName, True)
         End Try
     End Function
 #End Region
@@ -459,7 +459,7 @@ Partial Public Class clsReport4
             Return Rep.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTDAccessCashReg", g_modName, True)
+            Throw LANVOVEXError(ex, "GetTDAccessCashReg", g_modName, True)
         End Try
     End Function
 

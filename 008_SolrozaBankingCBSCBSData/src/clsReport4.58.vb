@@ -5,7 +5,7 @@ Imports System.data
 Imports Solroza.Banking.CBS.Enums.EnumClass
 Imports CBSFunctions
 Imports CBSIData.clsCheckdigit
-Imports CBSFunctions.basGen
+Imports Solroza.Banking.CBS.CBSData.basGen
 Imports CrystalDecisions.CrystalReports.Engine
 Imports System.Data.OracleClient
 Imports CBSFunctions.basFunctions
@@ -149,7 +149,7 @@ Partial Public Class clsReport4
         Catch ex As Exception
             ' Errors from the query or from loading the report are wrapped and rethrown, not
             ' returned as Nothing.
-            Throw VSTLError(ex, "getFiscalInterestReg", g_modName, True)
+            Throw LANVOVEXError(ex, "getFiscalInterestReg", g_modName, True)
         End Try
     End Function
 End Class

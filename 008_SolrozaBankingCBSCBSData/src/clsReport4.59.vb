@@ -14,7 +14,7 @@ Partial Public Class clsReport4
     ''' Builds the credit-bureau loan report as of pFDate for loan accounts whose sanctioned
     ''' principal is at least pLoanSanc. It returns Nothing with blnData False when no rows
     ''' match, and returns Nothing without changing blnData when the report template does not
-    ''' load. Any other error is wrapped by VSTLError and rethrown.
+    ''' load. Any other error is wrapped by LANVOVEXError and rethrown.
     ''' </summary>
     Public Function CIBReport(ByRef blnData As Boolean, ByVal pFDate As Date, ByVal pLoanSanc As Double, ByVal mworkingdate As DateTime, ByVal mbranchcode As Short, ByVal userid As String, ByVal terminalid As Integer) As CrystalDecisions.CrystalReports.Engine.ReportDocument
 
@@ -309,7 +309,7 @@ Partial Public Class clsReport4
         Catch ex As Exception
             ' The error is wrapped with the method and module name and rethrown. No partly
             ' built report is returned.
-            Throw VSTLError(ex, "CIBReport", g_modName, True)
+            Throw LANVOVEXError(ex, "CIBReport", g_modName, True)
         End Try
     End Function
 

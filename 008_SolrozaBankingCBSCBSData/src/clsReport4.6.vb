@@ -238,7 +238,7 @@ Partial Public Class clsReport4
             blndata = True
             GetInoperativeSlabRep = clsCall.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetInoperativeSlapRep", Me.g_modName, True)
+            Throw LANVOVEXError(ex, "GetInoperativeSlapRep", Me.g_modName, True)
         Finally
         End Try
 

@@ -68,7 +68,7 @@ Partial Public Class clsReport4
             Return objReport.m_Report
 
         Catch FrmEx As Exception
-            Throw VSTLError(FrmEx, "GetEmployeeAcList", g_modName, True)
+            Throw LANVOVEXError(FrmEx, "GetEmployeeAcList", g_modName, True)
         End Try
 
     End Function
@@ -140,7 +140,7 @@ Partial Public Class clsReport4
             objReport = Nothing
 
         Catch FrmEx As Exception
-            Throw VSTLError(FrmEx, "GetLoanTransactionList", g_modName, True)
+            Throw LANVOVEXError(FrmEx, "GetLoanTransactionList", g_modName, True)
         End Try
 
     End Function

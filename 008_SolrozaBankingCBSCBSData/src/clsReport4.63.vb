@@ -17,7 +17,7 @@ Partial Public Class clsReport4
 #Region "    GetBankWiseMinMaxBal    "
     ''' <summary>
     ''' Builds the min/max balance report for the period. When no account matches, it returns
-    ''' Nothing with blnData False. Any error is rethrown through VSTLError.
+    ''' Nothing with blnData False. Any error is rethrown through LANVOVEXError.
     ''' </summary>
     Function GetBankWiseMinMaxBal(ByRef blnData As Boolean, ByVal pCurr As String, ByVal pFAcType As Integer, ByVal pTAcType As Integer, ByVal SelType As Short, ByVal mFromDate As Date, ByVal mToDate As Date, ByVal mworkingdate As Date, ByVal mbranchcode As Short, ByVal userid As String, ByVal terminalid As Integer, ByVal StrTitle As String, Optional ByVal mRepType As Short = 0, Optional ByVal mAdvanceBorro As Short = 0, Optional ByVal mFCust As Double = 0, Optional ByVal mTCust As Double = 0, Optional ByVal mSkipZerobal As Short = 0, Optional ByVal strSelection As String = "") As CrystalDecisions.CrystalReports.Engine.ReportDocument
         Dim dtTemp As DataTable = New DataTable
@@ -192,7 +192,7 @@ Partial Public Class clsReport4
 
             GetBankWiseMinMaxBal = objrep.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBankWiseMinMaxBal", g_modName, True)
+            Throw LANVOVEXError(ex, "GetBankWiseMinMaxBal", g_modName, True)
         Finally
             dtTemp = Nothing
         End Try

@@ -75,7 +75,7 @@ Partial Public Class clsReport4
         Catch ex As Exception
             ' Every other failure is wrapped with this method's name and the module name
             ' before it is rethrown.
-            Throw VSTLError(ex, "GetBorroRepaymentSheet", g_modName, True)
+            Throw LANVOVEXError(ex, "GetBorroRepaymentSheet", g_modName, True)
         End Try
     End Function
     '---- GetTransactionList
@@ -202,7 +202,7 @@ Partial Public Class clsReport4
             blnData = True
             Return objRepFil.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTransactionList", g_modName, True)
+            Throw LANVOVEXError(ex, "GetTransactionList", g_modName, True)
         End Try
     End Function
 

@@ -235,7 +235,7 @@ Partial Public Class clsReport4
             End If
         Catch ex As Exception
             ' Every failure is rethrown as the wrapped error carrying g_modName.
-            Throw (VSTLError(ex, "GetCFAVoucherPrint", g_modName, True))
+            Throw (LANVOVEXError(ex, "GetCFAVoucherPrint", g_modName, True))
         End Try
     End Function
 

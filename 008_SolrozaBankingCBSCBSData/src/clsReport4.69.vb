@@ -527,8 +527,8 @@ Partial Public Class clsReport4
             blnData = True
             Return rep.m_Report
         Catch ex As Exception
-            ' Every failure is rethrown through VSTLError with this method's name.
-            Throw VSTLError(ex, "GetCashManagementDetails", g_modName, True)
+            ' Every failure is rethrown through LANVOVEXError with this method's name.
+            Throw LANVOVEXError(ex, "GetCashManagementDetails", g_modName, True)
         Finally
             ' Finally also runs on both early Return Nothing paths, so the drop happens on every
             ' exit.

@@ -339,7 +339,7 @@ Partial Public Class clsReport4
 
         Catch ex As Exception
             ' Errors are wrapped with the method name and g_modName before being rethrown.
-            Throw VSTLError(ex, "GetHoExtract", g_modName, True)
+            Throw LANVOVEXError(ex, "GetHoExtract", g_modName, True)
         Finally
 
             sql = Nothing

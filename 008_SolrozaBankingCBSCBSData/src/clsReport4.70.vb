@@ -187,9 +187,9 @@ Partial Public Class clsReport4
 			GetInWardOutWardReturn = mCrReport.m_Report
 
 		Catch ex As Exception
-			' Errors are wrapped by basGen.VSTLError and rethrown. The Finally block still runs
+			' Errors are wrapped by basGen.LANVOVEXError and rethrown. The Finally block still runs
 			' first.
-			Throw basGen.VSTLError(ex, "GetInWardReturn", g_modName, True)
+			Throw basGen.LANVOVEXError(ex, "GetInWardReturn", g_modName, True)
 
 		Finally
 			' The report is released only when blndata is False. On an exception, blndata keeps

@@ -35,7 +35,7 @@ Partial Public Class clsReport4
                 GetSalaryNormalAscii = Nothing : Exit Function
             End If
             ' These text object names must exist in the page header of report 10283, or the cast
-            ' throws and the error is rethrown through VSTLError.
+            ' throws and the error is rethrown through LANVOVEXError.
             CType(cReport.m_Report.ReportDefinition.Areas.Item("PageHeaderArea1").Sections(0).ReportObjects("Text14"), TextObject).Text = RepTitle
             CType(cReport.m_Report.ReportDefinition.Areas.Item("PageHeaderArea1").Sections(0).ReportObjects("text13"), TextObject).Text = gStrRepHeader
             CType(cReport.m_Report.ReportDefinition.Areas.Item("PageHeaderArea1").Sections(0).ReportObjects("text16"), TextObject).Text = userid & " / " & terminalid
@@ -43,7 +43,7 @@ Partial Public Class clsReport4
             blnData = True
             GetSalaryNormalAscii = cReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSalaryNormalAscii", g_modName, True)
+            Throw LANVOVEXError(ex, "GetSalaryNormalAscii", g_modName, True)
         End Try
     End Function
     ''' <summary>
@@ -154,7 +154,7 @@ Partial Public Class clsReport4
             GetCustomerCardReqResponseList = cReport.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCustomerCardReqResponseList", g_modName, True)
+            Throw LANVOVEXError(ex, "GetCustomerCardReqResponseList", g_modName, True)
         End Try
     End Function
     ''' <summary>
@@ -212,7 +212,7 @@ Partial Public Class clsReport4
             GetLockerSummary = cReport.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCustomerCardReqResponseList", g_modName, True)
+            Throw LANVOVEXError(ex, "GetCustomerCardReqResponseList", g_modName, True)
         End Try
     End Function
     ''' <summary>
@@ -236,7 +236,7 @@ Partial Public Class clsReport4
             dt = OpenDataTable(sql, "", True)
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUSerHistoryView", g_modName, True)
+            Throw LANVOVEXError(ex, "GetUSerHistoryView", g_modName, True)
         Finally
             ' This clears only the local variable. The table already returned to the caller is
             ' unaffected.
@@ -276,7 +276,7 @@ Partial Public Class clsReport4
             dt = OpenDataTable(sql, "", True)
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUserDisabledView", g_modName, True)
+            Throw LANVOVEXError(ex, "GetUserDisabledView", g_modName, True)
         Finally
             dt = Nothing
         End Try
@@ -344,7 +344,7 @@ Partial Public Class clsReport4
             Exit Function
         Catch ex As Exception
             ' The error is not rethrown, so the caller receives 0.
-            VSTLError(ex, "CalcDueRent", g_modName, True)
+            LANVOVEXError(ex, "CalcDueRent", g_modName, True)
         Finally
             dt = Nothing : dtOpen = Nothing
         End Try
@@ -369,7 +369,7 @@ Partial Public Class clsReport4
             End If
             Return OpenDataTable(strSQL, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLockerRentHistory", g_modName, True)
+            Throw LANVOVEXError(ex, "GetLockerRentHistory", g_modName, True)
         End Try
     End Function
 End Class

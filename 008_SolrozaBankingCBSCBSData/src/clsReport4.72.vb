@@ -56,7 +56,7 @@ Partial Public Class clsReport4
                 Return mRepObj.m_Report
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPeriodWiseSanctionRep", g_modName, True)
+            Throw LANVOVEXError(ex, "GetPeriodWiseSanctionRep", g_modName, True)
         End Try
     End Function
 
@@ -140,7 +140,7 @@ Partial Public Class clsReport4
                 Return mRepObj.m_Report
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOutstandingBalProduct", g_modName, True)
+            Throw LANVOVEXError(ex, "GetOutstandingBalProduct", g_modName, True)
         End Try
     End Function
 
@@ -221,7 +221,7 @@ Partial Public Class clsReport4
                 Return Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GLPLFinalHeadMappingReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GLPLFinalHeadMappingReport", g_modName, True)
         End Try
 
     End Function
@@ -353,7 +353,7 @@ Partial Public Class clsReport4
 ExitLine:
             Return pOutServiceTaxAmt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetServicetaxNew", g_modName, True)
+            Throw LANVOVEXError(ex, "GetServicetaxNew", g_modName, True)
         Finally
             ' Finally runs on every exit, including Exit Function and errors, so the placeholder
             ' always reflects the charge as it stands at that point.

@@ -76,7 +76,7 @@ Partial Public Class clsReport4
             blnData = True
             GetSwarojgarCreditCardReport = objReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSwarojgarCreditCardReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GetSwarojgarCreditCardReport", g_modName, True)
         End Try
 
     End Function
@@ -119,7 +119,7 @@ Partial Public Class clsReport4
             Return objReport.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetIndClearingInvalidRecords", g_modName, True)
+            Throw LANVOVEXError(ex, "GetIndClearingInvalidRecords", g_modName, True)
         End Try
     End Function
 
@@ -200,7 +200,7 @@ Partial Public Class clsReport4
             blnData = True
             Return objReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLoandisbursementReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GetLoandisbursementReport", g_modName, True)
         End Try
     End Function
 

@@ -245,7 +245,7 @@ Partial Public Class clsReport4
         Catch ex As Exception
             ' Any error is wrapped with the method and module name and rethrown, so a failure
             ' never returns a partial report.
-            Throw VSTLError(ex, "GetGoldLoanSchedule", g_modName, True)
+            Throw LANVOVEXError(ex, "GetGoldLoanSchedule", g_modName, True)
         Finally
             dtData = Nothing
             strSQL = Nothing
@@ -386,7 +386,7 @@ Partial Public Class clsReport4
             blnData = True
             rptD = objCall.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetIntimationToHOForPurchaseOfGold", g_modName, True)
+            Throw LANVOVEXError(ex, "GetIntimationToHOForPurchaseOfGold", g_modName, True)
         End Try
         Return rptD
     End Function

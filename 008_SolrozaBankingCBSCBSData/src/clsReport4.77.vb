@@ -105,7 +105,7 @@ Partial Public Class clsReport4
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetGoldDetailRegisterReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GetGoldDetailRegisterReport", g_modName, True)
         End Try
     End Function
 
@@ -289,8 +289,8 @@ Partial Public Class clsReport4
             Return clsReport.m_Report
 
         Catch ex As Exception
-            ' Errors are rethrown through VSTLError with the method and module name attached.
-            Throw VSTLError(ex, "GetDailyStmOfDDUnderMASK", g_modName, True)
+            ' Errors are rethrown through LANVOVEXError with the method and module name attached.
+            Throw LANVOVEXError(ex, "GetDailyStmOfDDUnderMASK", g_modName, True)
         End Try
     End Function
 End Class

@@ -87,7 +87,7 @@ Partial Public Class clsReport4
             blnData = True
             Return mRptCls.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCreditAdvice", g_modName, True)
+            Throw LANVOVEXError(ex, "GetCreditAdvice", g_modName, True)
         End Try
     End Function
 
@@ -144,7 +144,7 @@ Partial Public Class clsReport4
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSlipBookingTransData", g_modName, True)
+            Throw LANVOVEXError(ex, "GetSlipBookingTransData", g_modName, True)
         Finally
             StrSql = Nothing
             mTable = Nothing
@@ -234,7 +234,7 @@ Partial Public Class clsReport4
             blnData = True
             Return mRptCls.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMofGlobalChequeReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GetMofGlobalChequeReport", g_modName, True)
         Finally
             ' Clearing in Finally runs on both the return path and the throw path.
             If StrSql IsNot Nothing Then
@@ -267,7 +267,7 @@ Partial Public Class clsReport4
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetGLAccountnumber", g_modName, True)
+            Throw LANVOVEXError(ex, "GetGLAccountnumber", g_modName, True)
         Finally
             mDba = Nothing
         End Try

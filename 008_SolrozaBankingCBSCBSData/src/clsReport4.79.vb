@@ -147,7 +147,7 @@ Partial Public Class clsReport4
                 Return Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetInwardOutwardRegister", g_modName, True)
+            Throw LANVOVEXError(ex, "GetInwardOutwardRegister", g_modName, True)
 
         Finally
             ' Runs on every exit, including paths that used a single table and created nothing, so
@@ -256,7 +256,7 @@ Partial Public Class clsReport4
             blnData = True
             Return objCallReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCustHavingTwoOrMoreLoanAccount", g_modName, True)
+            Throw LANVOVEXError(ex, "GetCustHavingTwoOrMoreLoanAccount", g_modName, True)
         Finally
             ' The temporary table is dropped on every exit, including after errors.
             DropTableExist(strTempLoanTbl, True)
@@ -313,7 +313,7 @@ Partial Public Class clsReport4
             blnData = True
             Return objCallReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNPABalanceReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GetNPABalanceReport", g_modName, True)
         End Try
 
     End Function

@@ -123,7 +123,7 @@ Exitproc:
             blnData = True
             Return mobjReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFDRDBal", g_modName, True)
+            Throw LANVOVEXError(ex, "GetFDRDBal", g_modName, True)
         End Try
     End Function
 
@@ -292,7 +292,7 @@ Exitproc:
             blndata = True
             Return mobjReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "getExcemptionRegister", g_modName, True)
+            Throw LANVOVEXError(ex, "getExcemptionRegister", g_modName, True)
         Finally
             ' This runs on every exit, including the empty-result return and errors, so the work
             ' table never outlives the call.

@@ -161,7 +161,7 @@ Continue_Loop:
                 sqlStrSelection.Length = 0
                 sqlStrSelection = Nothing
             End If
-            Throw VSTLError(ex, "getLoanNPAInterestReceivableForArian", g_modName, True)
+            Throw LANVOVEXError(ex, "getLoanNPAInterestReceivableForArian", g_modName, True)
         Finally
         End Try
     End Function

@@ -164,7 +164,7 @@ Partial Public Class clsReport4
 
         Catch exc As Exception
             ' Errors are rethrown tagged with the routine name and g_modName.
-            Throw VSTLError(exc, "GetLoanBalanceRegister", g_modName, True)
+            Throw LANVOVEXError(exc, "GetLoanBalanceRegister", g_modName, True)
         End Try
     End Function
 
@@ -291,7 +291,7 @@ Partial Public Class clsReport4
             blnData = True
             Return oReport.m_Report
         Catch exc As Exception
-            Throw VSTLError(exc, "GetInspectionReport", g_modName, True)
+            Throw LANVOVEXError(exc, "GetInspectionReport", g_modName, True)
         End Try
     End Function
 

@@ -152,7 +152,7 @@ Partial Public Class clsReport4
             Return m_Report.m_Report
         Catch ex As Exception
             ' Errors are rethrown wrapped with the method name and g_modName.
-            Throw VSTLError(ex, "GetLoanCRARLien", g_modName, True)
+            Throw LANVOVEXError(ex, "GetLoanCRARLien", g_modName, True)
         End Try
     End Function
     ''' <summary>
@@ -311,7 +311,7 @@ Partial Public Class clsReport4
             blnData = True
             Return CrReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMonthlyDemandCollection", g_modName, True)
+            Throw LANVOVEXError(ex, "GetMonthlyDemandCollection", g_modName, True)
         Finally
             If Not IsNothing(rsTemp) Then
                 rsTemp.Rows.Clear()
@@ -394,7 +394,7 @@ Partial Public Class clsReport4
             blnData = True
             Return m_Report.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCompromiseLoanDetails", g_modName, True)
+            Throw LANVOVEXError(ex, "GetCompromiseLoanDetails", g_modName, True)
         End Try
     End Function
 End Class

@@ -236,7 +236,7 @@ Partial Public Class clsReport4
                 Return tmpClsRep.m_Report
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAdvanceYield", g_modName, True)
+            Throw LANVOVEXError(ex, "GetAdvanceYield", g_modName, True)
 
         Finally
             Select Case DBType

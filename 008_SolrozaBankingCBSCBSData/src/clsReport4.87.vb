@@ -590,7 +590,7 @@ Partial Public Class clsReport4
         Catch ex As Exception
             ' Every failure, including the overflow above, is rethrown through the shared error
             ' wrapper with this method name.
-            Throw basGen.VSTLError(ex, "GetProfitSharingRep", g_modName, True)
+            Throw basGen.LANVOVEXError(ex, "GetProfitSharingRep", g_modName, True)
         End Try
     End Function
 

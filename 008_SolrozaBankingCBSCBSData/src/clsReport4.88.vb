@@ -85,7 +85,7 @@ Partial Public Class clsReport4
             m_rptObject = Nothing
             Exit Function
         Catch exp As Exception
-            Throw VSTLError(exp, "GetKPIReport", g_modName, True)
+            Throw LANVOVEXError(exp, "GetKPIReport", g_modName, True)
         End Try
     End Function
     ''' <summary>
@@ -136,7 +136,7 @@ Partial Public Class clsReport4
             m_rptObject = Nothing
             Exit Function
         Catch exp As Exception
-            Throw VSTLError(exp, "GetInspectionReport", g_modName, True)
+            Throw LANVOVEXError(exp, "GetInspectionReport", g_modName, True)
 
         End Try
     End Function
@@ -202,7 +202,7 @@ Partial Public Class clsReport4
                 Return Nothing
             End If
         Catch exp As Exception
-            Throw VSTLError(exp, "GetSameCustomerAcOpenCloseRep", g_modName, True)
+            Throw LANVOVEXError(exp, "GetSameCustomerAcOpenCloseRep", g_modName, True)
         End Try
     End Function
     ''' <summary>
@@ -256,7 +256,7 @@ ByVal mworkingdate As Date, ByVal mbranchcode As Integer, ByVal userid As String
             blnData = True
             GetClosedLoanReport = m_rptObject.m_Report
         Catch exp As Exception
-            Throw VSTLError(exp, "GetClosedLoanReport", g_modName, True)
+            Throw LANVOVEXError(exp, "GetClosedLoanReport", g_modName, True)
         End Try
     End Function
     ''' <summary>
@@ -320,7 +320,7 @@ ByVal mworkingdate As Date, ByVal mbranchcode As Integer, ByVal userid As String
             m_rptObject = Nothing
             Exit Function
         Catch exp As Exception
-            Throw VSTLError(exp, "GetGiftGivenList", g_modName, True)
+            Throw LANVOVEXError(exp, "GetGiftGivenList", g_modName, True)
 
         End Try
     End Function
@@ -378,7 +378,7 @@ ByVal mworkingdate As Date, ByVal mbranchcode As Integer, ByVal userid As String
             blnData = True
             GetChangestoSDABSOFormsReport = m_rptObject.m_Report
         Catch exp As Exception
-            Throw VSTLError(exp, "GetChangestoSDABSOFormsReport", g_modName, True)
+            Throw LANVOVEXError(exp, "GetChangestoSDABSOFormsReport", g_modName, True)
         End Try
     End Function
     ''' <summary>
@@ -429,7 +429,7 @@ ByVal mworkingdate As Date, ByVal mbranchcode As Integer, ByVal userid As String
             blnData = True
             GetSDABSOInvalidEntryReport = m_rptObject.m_Report
         Catch exp As Exception
-            Throw VSTLError(exp, "GetSDABSOInvalidEntryReport", g_modName, True)
+            Throw LANVOVEXError(exp, "GetSDABSOInvalidEntryReport", g_modName, True)
         End Try
     End Function
 
@@ -487,7 +487,7 @@ ByVal mworkingdate As Date, ByVal mbranchcode As Integer, ByVal userid As String
             m_rptObject = Nothing
             Exit Function
         Catch exp As Exception
-            Throw VSTLError(exp, "GETJPSToPELAcList", g_modName, True)
+            Throw LANVOVEXError(exp, "GETJPSToPELAcList", g_modName, True)
 
         End Try
     End Function

@@ -74,7 +74,7 @@ Partial Public Class clsReport4
 
         Catch ex As Exception
             ' Errors are rethrown wrapped with the method name and g_modName.
-            Throw VSTLError(ex, "GEtLimitAssetValuation", g_modName, True)
+            Throw LANVOVEXError(ex, "GEtLimitAssetValuation", g_modName, True)
         End Try
 
     End Function
@@ -130,7 +130,7 @@ Partial Public Class clsReport4
             callrpt = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNotAppliedInterestRep", g_modName, True)
+            Throw LANVOVEXError(ex, "GetNotAppliedInterestRep", g_modName, True)
         End Try
 
     End Function
@@ -169,7 +169,7 @@ Partial Public Class clsReport4
             callrpt = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GETPELRegularIrrregularBonusList", g_modName, True)
+            Throw LANVOVEXError(ex, "GETPELRegularIrrregularBonusList", g_modName, True)
         End Try
 
     End Function
@@ -216,7 +216,7 @@ Partial Public Class clsReport4
             End If
 
             ' These header assignments have no local guard. A template lacking Text14, text13 or
-            ' text16 raises through VSTLError, which the other reports avoid.
+            ' text16 raises through LANVOVEXError, which the other reports avoid.
             CType(callrpt.m_Report.ReportDefinition.ReportObjects("Text14"), TextObject).Text = "Booking Clearing Transactions For AcType From " & pFAcType & " To " & pTAcType & " , As on : " & mworkingdate.ToString("dd/MM/yyyy")
             CType(callrpt.m_Report.ReportDefinition.ReportObjects("text13"), TextObject).Text = gStrRepHeader
             CType(callrpt.m_Report.ReportDefinition.ReportObjects("text16"), TextObject).Text = userid & " / " & terminalid
@@ -227,7 +227,7 @@ Partial Public Class clsReport4
             GetBookibClgTransactions = callrpt.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBookibClgTransactions", g_modName, True)
+            Throw LANVOVEXError(ex, "GetBookibClgTransactions", g_modName, True)
         End Try
 
 

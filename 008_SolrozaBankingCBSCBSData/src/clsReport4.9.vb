@@ -115,7 +115,7 @@ Partial Public Class clsReport4
 
         Catch ex As Exception
             ' Wraps the error with the method and module name for the caller.
-            Throw VSTLError(ex, "getFDReceiptCustody", g_modName, True)
+            Throw LANVOVEXError(ex, "getFDReceiptCustody", g_modName, True)
         End Try
     End Function
 
@@ -183,7 +183,7 @@ Partial Public Class clsReport4
             getFDRenewRequest = objrep.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "", g_modName, True)
+            Throw LANVOVEXError(ex, "", g_modName, True)
         End Try
     End Function
 

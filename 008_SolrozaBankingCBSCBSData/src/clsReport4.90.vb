@@ -260,9 +260,9 @@ Partial Public Class clsReport4
             obj = Nothing
 
         Catch ex As Exception
-            ' Errors from any step, including the SQL, are rethrown through VSTLError with this
+            ' Errors from any step, including the SQL, are rethrown through LANVOVEXError with this
             ' method's name and g_modName.
-            Throw VSTLError(ex, "GetSanctionAuthoritywiseRep", g_modName, True)
+            Throw LANVOVEXError(ex, "GetSanctionAuthoritywiseRep", g_modName, True)
         End Try
     End Function
 

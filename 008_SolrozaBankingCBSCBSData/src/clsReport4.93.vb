@@ -158,7 +158,7 @@ Partial Public Class clsReport4
             End If
 
             ' These object names must match the report template, or the cast throws and the error
-            ' is rethrown through VSTLError.
+            ' is rethrown through LANVOVEXError.
             CType(m_Report.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("Text14"), TextObject).Text = StrTItle
             CType(m_Report.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("text13"), TextObject).Text = gStrRepHeader
             CType(m_Report.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("text16"), TextObject).Text = userid & " / " & terminalid
@@ -167,7 +167,7 @@ Partial Public Class clsReport4
             Return m_Report.m_Report
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetFdRateWiseDepositKUCB", g_modName, True)
+            Throw LANVOVEXError(ex, "GetFdRateWiseDepositKUCB", g_modName, True)
         End Try
     End Function
 
@@ -291,7 +291,7 @@ Partial Public Class clsReport4
             blnData = True
             Return m_Report.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRDAgentWiseBal", g_modName, True)
+            Throw LANVOVEXError(ex, "GetRDAgentWiseBal", g_modName, True)
 
         Finally
             strSql = Nothing

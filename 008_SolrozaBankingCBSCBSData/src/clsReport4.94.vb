@@ -81,8 +81,8 @@ Partial Public Class clsReport4
             End If
             Return mDtTemp
         Catch ex As Exception
-            ' Errors are rethrown wrapped by VSTLError with the method and module names.
-            Throw VSTLError(ex, "GetMoneyExchangeChart", g_modName, True)
+            ' Errors are rethrown wrapped by LANVOVEXError with the method and module names.
+            Throw LANVOVEXError(ex, "GetMoneyExchangeChart", g_modName, True)
         Finally
 
         End Try
@@ -218,7 +218,7 @@ Partial Public Class clsReport4
             Return clsBal.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBudgetProfitLoss", g_modName, True)
+            Throw LANVOVEXError(ex, "GetBudgetProfitLoss", g_modName, True)
         Finally
             ' The temporary table is dropped on every exit, including the empty result and errors.
             DropTableExist((TempTable), True)

@@ -148,7 +148,7 @@ Partial Public Class clsReport4
             blndata = True
             GetBudgetEstimatedReport = clsReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBudgetProfitLoss", g_modName, True)
+            Throw LANVOVEXError(ex, "GetBudgetProfitLoss", g_modName, True)
         Finally
             ' The rows were already copied into dsData, so the report no longer needs the
             ' temporary table. This drop also runs on Exit Function and after an error.
@@ -254,7 +254,7 @@ Partial Public Class clsReport4
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAllAccountsBudget", g_modName, True)
+            Throw LANVOVEXError(ex, "GetAllAccountsBudget", g_modName, True)
         Finally
         End Try
     End Function

@@ -133,7 +133,7 @@ Partial Public Class clsReport4
             GetAcOpenedWithFirstTransactionAmount = objCallReports.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcOpenedWithFirstTransactionAmount", g_modName, True)
+            Throw LANVOVEXError(ex, "GetAcOpenedWithFirstTransactionAmount", g_modName, True)
         End Try
     End Function
 
@@ -238,7 +238,7 @@ Partial Public Class clsReport4
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCustomerRiskCategoryWiseReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GetCustomerRiskCategoryWiseReport", g_modName, True)
         End Try
     End Function
 
@@ -306,7 +306,7 @@ Partial Public Class clsReport4
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCustomerRiskCategoryHistoryReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GetCustomerRiskCategoryHistoryReport", g_modName, True)
         End Try
     End Function
 
@@ -364,7 +364,7 @@ Partial Public Class clsReport4
             blnDataChk = True
             GetRiskCategoryParameterHistoryReport = objCallReports.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRiskCategoryParameterHistoryReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GetRiskCategoryParameterHistoryReport", g_modName, True)
         End Try
     End Function
 

@@ -1,6 +1,6 @@
 #Region "Imports"
 Imports Solroza.Banking.CBS.Enums.EnumClass
-Imports Solroza.Banking.CBS.Functions.basGen
+Imports Solroza.Banking.CBS.CBSData.basGen
 Imports Solroza.Banking.CBS.Functions.clsGlobalization
 Imports CrystalDecisions.CrystalReports.Engine
 
@@ -77,7 +77,7 @@ Partial Public Class clsReport4
 
             Return objcallrep.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLimitProcessingChgReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GetLimitProcessingChgReport", g_modName, True)
         End Try
     End Function
 

@@ -278,7 +278,7 @@ Partial Public Class clsReport4
                 GetPayOrderReg = objReport.m_Report
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPayOrderReg", g_modName, True)
+            Throw LANVOVEXError(ex, "GetPayOrderReg", g_modName, True)
         End Try
     End Function
 

@@ -311,7 +311,7 @@ Partial Public Class clsReport5
             Return ClsReport.m_Report
         Catch ex As Exception
             ' On this path blndata keeps whatever value the caller passed in.
-            Throw VSTLError(ex, "GetDDScroll", g_modName, True)
+            Throw LANVOVEXError(ex, "GetDDScroll", g_modName, True)
         End Try
     End Function
 #End Region

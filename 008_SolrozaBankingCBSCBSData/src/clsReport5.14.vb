@@ -175,8 +175,8 @@ Partial Public Class clsReport5
             blndata = True
             Return mclsReports.m_Report
         Catch ex As Exception
-            ' Every error is rethrown through VSTLError with the function and module name.
-            Throw VSTLError(ex, "GetTTMTScroll", g_modName, True)
+            ' Every error is rethrown through LANVOVEXError with the function and module name.
+            Throw LANVOVEXError(ex, "GetTTMTScroll", g_modName, True)
         End Try
     End Function
 End Class

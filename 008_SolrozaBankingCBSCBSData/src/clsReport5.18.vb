@@ -111,9 +111,9 @@ Inherits clsCommon
             End If
 
         Catch ex As Exception
-            ' Any failure is wrapped by VSTLError with the method and module name and thrown
+            ' Any failure is wrapped by LANVOVEXError with the method and module name and thrown
             ' again.
-            Throw VSTLError(ex, "getutilitytranscroll", g_modName, True)
+            Throw LANVOVEXError(ex, "getutilitytranscroll", g_modName, True)
         Finally
         End Try
 
@@ -233,7 +233,7 @@ Inherits clsCommon
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetGovTransactionScroll", g_modName, True)
+            Throw LANVOVEXError(ex, "GetGovTransactionScroll", g_modName, True)
         Finally
         End Try
 

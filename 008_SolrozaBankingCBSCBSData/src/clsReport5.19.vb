@@ -168,7 +168,7 @@ Partial Public Class clsReport5
             GetTellerScroll = objrep.m_Report
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTellerScroll", g_modName, True)
+            Throw LANVOVEXError(ex, "GetTellerScroll", g_modName, True)
         End Try
     End Function
 
@@ -215,9 +215,9 @@ Partial Public Class clsReport5
             End If
 
         Catch ex As Exception
-            ' Errors are rethrown through VSTLError, tagged with the method name and module
+            ' Errors are rethrown through LANVOVEXError, tagged with the method name and module
             ' name.
-            Throw VSTLError(ex, "GetTransactionScroll", g_modName, True)
+            Throw LANVOVEXError(ex, "GetTransactionScroll", g_modName, True)
         End Try
     End Function
 

@@ -691,9 +691,9 @@ Partial Public Class clsReport5
                 GetScroll = rptScroll.m_Report
             End If
         Catch ex As Exception
-            ' The error is rethrown through VSTLError. The Finally block still drops the temporary
+            ' The error is rethrown through LANVOVEXError. The Finally block still drops the temporary
             ' table and releases both DataTables.
-            Throw VSTLError(ex, "GetScroll", g_modName, True)
+            Throw LANVOVEXError(ex, "GetScroll", g_modName, True)
         Finally
             ' mTempTable is set only for monthly runs, so daily runs never drop anything here.
             If Trim(mTempTable) <> "" Then DropTableExist(mTempTable, True)

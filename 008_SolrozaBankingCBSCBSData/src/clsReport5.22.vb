@@ -560,7 +560,7 @@ Partial Public Class clsReport5
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBankWiseClgScroll", g_modName, True)
+            Throw LANVOVEXError(ex, "GetBankWiseClgScroll", g_modName, True)
         Finally
 
             ' TmpBinary stays empty unless the monthly path named a table, so the drop runs only

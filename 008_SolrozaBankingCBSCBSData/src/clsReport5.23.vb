@@ -1081,8 +1081,8 @@ Partial Public Class clsReport5
             End If
         Catch Ex As Exception
 
-            ' Every error is rethrown through VSTLError, and Finally still runs.
-            Throw VSTLError(Ex, "GetCreditClearing", g_modName, True)
+            ' Every error is rethrown through LANVOVEXError, and Finally still runs.
+            Throw LANVOVEXError(Ex, "GetCreditClearing", g_modName, True)
 
         Finally
 

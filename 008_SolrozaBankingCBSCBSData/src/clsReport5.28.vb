@@ -627,8 +627,8 @@ SkipAcSelectQry:
 
         Catch myex As Exception
             ' Failures from query building, data loading or report loading surface here, rethrown
-            ' through VSTLError with the method and module names.
-            Throw VSTLError(myex, "getOpenCloseRegister", g_modName, True)
+            ' through LANVOVEXError with the method and module names.
+            Throw LANVOVEXError(myex, "getOpenCloseRegister", g_modName, True)
 
         Finally
             ' Clears both builders whether the method returned or threw.

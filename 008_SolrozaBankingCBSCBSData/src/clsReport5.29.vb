@@ -102,7 +102,7 @@ Partial Public Class clsReport5
             objRepDoc.m_Report.Database.Tables(0).SetDataSource(dtTable)
 
             ' These names must match the subreports embedded in report 13406, or the lookup
-            ' throws and the error goes through VSTLError.
+            ' throws and the error goes through LANVOVEXError.
             objRepDoc.m_Report.Subreports("AcOpenCloseBranchSummA4.rpt").Database.Tables(0).SetDataSource(dtSummary)
             objRepDoc.m_Report.Subreports("AcOpenCloseAcTypeSummA4.rpt").Database.Tables(0).SetDataSource(dtAcTypeSummary)
 
@@ -110,8 +110,8 @@ Partial Public Class clsReport5
             blnData = True
 
         Catch ex As Exception
-            ' Errors are rethrown through VSTLError with the method and module name.
-            Throw VSTLError(ex, "getAccountOpenCloseRegisterNew", g_modName, True)
+            ' Errors are rethrown through LANVOVEXError with the method and module name.
+            Throw LANVOVEXError(ex, "getAccountOpenCloseRegisterNew", g_modName, True)
         End Try
     End Function
 
@@ -347,7 +347,7 @@ Partial Public Class clsReport5
             GetBakhtRep = objRepDoc.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBakhtRep", g_modName, True)
+            Throw LANVOVEXError(ex, "GetBakhtRep", g_modName, True)
         Finally
 
             ' Clearing the locals does not affect the returned ReportDocument, which the

@@ -89,9 +89,9 @@ Partial Public Class clsReport5
             Return objCRReport.m_Report
 
         Catch ex As Exception
-            ' Every failure reaches the caller wrapped by VSTLError, tagged with the method name
+            ' Every failure reaches the caller wrapped by LANVOVEXError, tagged with the method name
             ' and module.
-            Throw VSTLError(ex, "GetForm26QAA", g_modName, True)
+            Throw LANVOVEXError(ex, "GetForm26QAA", g_modName, True)
         Finally
             ' The return value is already evaluated before Finally runs, so clearing these locals
             ' does not affect the document handed back.
@@ -196,7 +196,7 @@ Partial Public Class clsReport5
             Return objCRReport.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAccountWithZero", g_modName, True)
+            Throw LANVOVEXError(ex, "GetAccountWithZero", g_modName, True)
         Finally
             tblReport = Nothing
             objCRReport = Nothing
@@ -276,7 +276,7 @@ Partial Public Class clsReport5
             Return objCRReport.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBCTTTrans", g_modName, True)
+            Throw LANVOVEXError(ex, "GetBCTTTrans", g_modName, True)
         Finally
             tblReport = Nothing
             objCRReport = Nothing

@@ -166,7 +166,7 @@ Partial Public Class clsReport5
             objCallReport = Nothing
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRDForCashTrnWithPurposeCode", g_modName, True)
+            Throw LANVOVEXError(ex, "GetRDForCashTrnWithPurposeCode", g_modName, True)
         End Try
     End Function
 
@@ -211,7 +211,7 @@ Partial Public Class clsReport5
             objCallReport = Nothing
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTPPRep", g_modName, True)
+            Throw LANVOVEXError(ex, "GetTPPRep", g_modName, True)
         End Try
     End Function
 
@@ -296,7 +296,7 @@ Optional ByVal strTmpTable As String = "", Optional ByVal iBankNature As Short =
             objCallReport = Nothing
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetServiceTaxDaily", g_modName, True)
+            Throw LANVOVEXError(ex, "GetServiceTaxDaily", g_modName, True)
         End Try
     End Function
 

@@ -492,9 +492,9 @@ Partial Public Class clsReport5
 
         Catch ex As Exception
             ' Any exception from loading, laying out, querying or binding leaves as the exception
-            ' from VSTLError tagged "GetECS". blndata is never assigned on this path, so it keeps
+            ' from LANVOVEXError tagged "GetECS". blndata is never assigned on this path, so it keeps
             ' the caller's value.
-            Throw VSTLError(ex, "GetECS", g_modName, True)
+            Throw LANVOVEXError(ex, "GetECS", g_modName, True)
         Finally
             ' Setting these to Nothing only drops the local references and disposes neither
             ' object. The returned ReportDocument therefore stays usable, and its disposal falls

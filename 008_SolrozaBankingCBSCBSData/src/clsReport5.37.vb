@@ -113,7 +113,7 @@ Partial Public Class clsReport5
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetExcessBalanceData", g_modName, True)
+            Throw LANVOVEXError(ex, "GetExcessBalanceData", g_modName, True)
         Finally
             ' Runs on success and failure alike, so the work table is removed either way.
             If Not ExcessAmtTblName.Trim = "" Then
@@ -405,7 +405,7 @@ Partial Public Class clsReport5
             mcall = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNPARegister", g_modName, True)
+            Throw LANVOVEXError(ex, "GetNPARegister", g_modName, True)
         End Try
 
     End Function

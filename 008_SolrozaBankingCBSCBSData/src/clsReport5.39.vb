@@ -188,7 +188,7 @@ Partial Public Class clsReport5
             blnData = True
             GetBalBookGrpSubGrp = ObjReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBalBookGrpSubGrp", g_modName, True)
+            Throw LANVOVEXError(ex, "GetBalBookGrpSubGrp", g_modName, True)
         Finally
             ' Finally also runs after the early Exit Function and after an error, so the work
             ' table is dropped on every path once its name has been set.
@@ -235,7 +235,7 @@ Partial Public Class clsReport5
                 GetStatementListForMultiBalGroup = ObjReport.m_Report
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetStatementListForMultiBalGroup", g_modName, True)
+            Throw LANVOVEXError(ex, "GetStatementListForMultiBalGroup", g_modName, True)
         End Try
     End Function
 
@@ -299,7 +299,7 @@ Partial Public Class clsReport5
             blnData = True
             GetSBCABalanceShort = ObjReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSBCABalanceShort", g_modName, True)
+            Throw LANVOVEXError(ex, "GetSBCABalanceShort", g_modName, True)
         Finally
             ' StrTable is set only on the bank-nature-20 path, so only that path drops a table.
             If StrTable <> String.Empty Then DropTableExist(StrTable, True)

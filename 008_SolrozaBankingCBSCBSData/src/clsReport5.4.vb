@@ -135,9 +135,9 @@ Partial Public Class clsReport5
             blndata = True
             GetAccOpenedScroll = objCall.m_Report
         Catch ex As Exception
-            ' VSTLError wraps the exception with the function name and module name before it is
+            ' LANVOVEXError wraps the exception with the function name and module name before it is
             ' rethrown.
-            Throw VSTLError(ex, "GetAccOpenedScroll", g_modName, True)
+            Throw LANVOVEXError(ex, "GetAccOpenedScroll", g_modName, True)
         End Try
     End Function
 
@@ -268,7 +268,7 @@ Partial Public Class clsReport5
 
             GetRejTranScroll = objCall.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRejTranScroll", g_modName, True)
+            Throw LANVOVEXError(ex, "GetRejTranScroll", g_modName, True)
         End Try
     End Function
 
@@ -364,7 +364,7 @@ Partial Public Class clsReport5
 
             GetTODScroll = objCall.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTODScroll", g_modName, True)
+            Throw LANVOVEXError(ex, "GetTODScroll", g_modName, True)
         End Try
     End Function
 

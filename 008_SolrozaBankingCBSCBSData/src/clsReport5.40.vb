@@ -300,7 +300,7 @@ Partial Public Class clsReport5
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCreditClearing", g_modName, True)
+            Throw LANVOVEXError(ex, "GetCreditClearing", g_modName, True)
         Finally
             If Not IsNothing(dtmain) Then
                 dtmain.Clear()

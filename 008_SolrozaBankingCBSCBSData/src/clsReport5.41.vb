@@ -286,7 +286,7 @@ Partial Public Class clsReport5
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetCreditCashTransfer", g_modName, True)    '<ERROR TRAP>
+            Throw LANVOVEXError(ex, "GetCreditCashTransfer", g_modName, True)    '<ERROR TRAP>
 
         Finally
 
@@ -337,7 +337,7 @@ Partial Public Class clsReport5
             GetStaffLoanBal = objReport.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetStaffLoanBal", g_modName, True)    '<ERROR TRAP>
+            Throw LANVOVEXError(ex, "GetStaffLoanBal", g_modName, True)    '<ERROR TRAP>
         End Try
 
     End Function
@@ -356,7 +356,7 @@ Partial Public Class clsReport5
             GetFDInterestCalc = OpenDataTable(strsql, "", True)
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetFDInterestCalc", g_modName, True)    '<ERROR TRAP>
+            Throw LANVOVEXError(ex, "GetFDInterestCalc", g_modName, True)    '<ERROR TRAP>
         End Try
     End Function
 End Class

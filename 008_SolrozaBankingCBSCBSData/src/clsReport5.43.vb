@@ -545,7 +545,7 @@ Partial Public Class clsReport5
         Catch ex As Exception
             ' Errors are rethrown wrapped with the method and module name. The Finally cleanup
             ' still runs.
-            Throw VSTLError(ex, "GetNRBBalSheetAndProfitLoss", g_modName)
+            Throw LANVOVEXError(ex, "GetNRBBalSheetAndProfitLoss", g_modName)
         Finally
             ' Finally also runs on the early Exit Function paths. Oracle tables are dropped
             ' explicitly; on SQL Server only cnClose runs, and the # tables end with their

@@ -232,7 +232,7 @@ Partial Public Class clsReport5
 		Catch ex As Exception
 			' Errors are wrapped with the method and module name and rethrown. The Finally block
 			' still runs first.
-			Throw (VSTLError(ex, "GetScrollBR_SP", g_modName, True))
+			Throw (LANVOVEXError(ex, "GetScrollBR_SP", g_modName, True))
 
 		Finally
 

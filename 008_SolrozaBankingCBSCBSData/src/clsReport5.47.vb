@@ -287,7 +287,7 @@ Partial Public Class clsReport5
         Catch Exp As Exception
             ' The exception is wrapped with this method's name and rethrown. blndata remains
             ' False.
-            Throw VSTLError(Exp, "GetCreditClearing_SP", g_modName, True)
+            Throw LANVOVEXError(Exp, "GetCreditClearing_SP", g_modName, True)
 
         Finally
             ' Runs on success and on failure.

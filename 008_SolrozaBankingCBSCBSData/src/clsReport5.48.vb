@@ -352,7 +352,7 @@ Partial Public Class clsReport5
         Catch ex As Exception
             ' Any error is rethrown wrapped with the method and module name. The Finally block
             ' still clears the tables.
-            Throw VSTLError(ex, "GetBankWiseClgScroll_SP", g_modName, True)
+            Throw LANVOVEXError(ex, "GetBankWiseClgScroll_SP", g_modName, True)
         Finally
             If Not IsNothing(dttrans) Then
                 dttrans.Clear()

@@ -187,8 +187,8 @@ Partial Public Class clsReport5
 
         Catch ex As Exception
 
-            ' Every failure is rethrown through VSTLError with this method's name and g_modName.
-            Throw VSTLError(ex, "GetSlipClgBooking_SP", g_modName, True)
+            ' Every failure is rethrown through LANVOVEXError with this method's name and g_modName.
+            Throw LANVOVEXError(ex, "GetSlipClgBooking_SP", g_modName, True)
 
         Finally
             If Not IsNothing(rsData) Then rsData.Clear() : rsData.Dispose() : rsData = Nothing
@@ -236,7 +236,7 @@ Partial Public Class clsReport5
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetBookingClgDetails", g_modName, True)
+            Throw LANVOVEXError(ex, "GetBookingClgDetails", g_modName, True)
 
         End Try
 

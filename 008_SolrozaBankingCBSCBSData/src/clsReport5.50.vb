@@ -755,7 +755,7 @@ Partial Public Class clsReport5
             rptSTD = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNPARegisterForMaha", g_modName, True)
+            Throw LANVOVEXError(ex, "GetNPARegisterForMaha", g_modName, True)
         Finally
             ' Finally runs on every exit, including the early Exit Function paths and exceptions.
             ' On Oracle the temp table name is dropped here. On SQL Server the #-prefixed table

@@ -249,8 +249,8 @@ Partial Public Class clsReport5
             tmpReport = Nothing
 
         Catch ex As Exception
-            ' Any exception is rethrown through VSTLError with the method and module names.
-            Throw VSTLError(ex, "GetEVBEFENLedgerStatement", g_modName, True)
+            ' Any exception is rethrown through LANVOVEXError with the method and module names.
+            Throw LANVOVEXError(ex, "GetEVBEFENLedgerStatement", g_modName, True)
         End Try
 
 Exit_Function:
@@ -436,7 +436,7 @@ Exit_Function:
             tmpReport = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetEVBEFENBorrLoanRepay", g_modName, True)
+            Throw LANVOVEXError(ex, "GetEVBEFENBorrLoanRepay", g_modName, True)
         End Try
 
 Exit_Function:

@@ -387,7 +387,7 @@ ByVal mFromTerm As Integer, ByVal mToTerm As Integer, ByVal mFromDate As Date, _
             Return rptMain
         Catch Exc As Exception
             ' Every failure reaches the caller wrapped with the method and module name.
-            Throw VSTLError(Exc, "GetEVBEFENBorrAdvStatement", g_modName, True)
+            Throw LANVOVEXError(Exc, "GetEVBEFENBorrAdvStatement", g_modName, True)
         End Try
     End Function
 

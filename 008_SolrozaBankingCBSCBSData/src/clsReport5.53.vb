@@ -101,7 +101,7 @@ Partial Public Class clsReport5
             GetIntRateLockList = m_Report.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetIntRateLockList", g_modName, True)
+            Throw LANVOVEXError(ex, "GetIntRateLockList", g_modName, True)
         End Try
     End Function
 
@@ -175,7 +175,7 @@ Partial Public Class clsReport5
             GetAccRecoveryAssignList = m_Report.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAccRecoveryAssignList", g_modName, True)
+            Throw LANVOVEXError(ex, "GetAccRecoveryAssignList", g_modName, True)
         End Try
     End Function
 

@@ -266,7 +266,7 @@ Partial Public Class clsReport5
         Catch ex As Exception
             ' Errors are rethrown wrapped with this function's name and g_modName, so the caller
             ' never receives a half-built report.
-            Throw VSTLError(ex, "GetEVBEFENDayWiseBalanceStatement", g_modName, True)
+            Throw LANVOVEXError(ex, "GetEVBEFENDayWiseBalanceStatement", g_modName, True)
         End Try
     End Function
 

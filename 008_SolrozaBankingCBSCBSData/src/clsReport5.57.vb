@@ -681,7 +681,7 @@ Partial Public Class clsReport5
         Catch ex As Exception
             ' Every failure is rethrown as a wrapped error naming this function. Callers get an
             ' exception, not Nothing.
-            Throw VSTLError(ex, "GetProposedNPAList", g_modName, True)
+            Throw LANVOVEXError(ex, "GetProposedNPAList", g_modName, True)
         End Try
     End Function
 

@@ -535,9 +535,9 @@ Partial Public Class clsReport5
             blnData = True
             Return objReport.m_Report
         Catch ex As Exception
-            ' Any failure is wrapped by VSTLError with the method and module names and thrown on
+            ' Any failure is wrapped by LANVOVEXError with the method and module names and thrown on
             ' to the caller.
-            Throw VSTLError(ex, "GetPurchaseWiseReliasactionLossGainReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GetPurchaseWiseReliasactionLossGainReport", g_modName, True)
         Finally
             ' This only drops the local wrapper reference. The report it returned has already been
             ' handed to the caller.

@@ -141,7 +141,7 @@ Partial Public Class clsReport5
             blnData = True
             Return objRep.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBalLimitDetail", g_modName, True)
+            Throw LANVOVEXError(ex, "GetBalLimitDetail", g_modName, True)
         End Try
     End Function
 
@@ -231,7 +231,7 @@ Partial Public Class clsReport5
             blnData = True
             Return objRep.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAdvanceLoanBalanceReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GetAdvanceLoanBalanceReport", g_modName, True)
         End Try
     End Function
 
@@ -275,7 +275,7 @@ Partial Public Class clsReport5
             blnData = True
             Return objRep.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNomineeMemberList", g_modName, True)
+            Throw LANVOVEXError(ex, "GetNomineeMemberList", g_modName, True)
         End Try
     End Function
     Public Function GetResolutionWiseInstallment(ByRef blnData As Boolean, ByVal FromActype As Integer, ByVal ToAcType As Integer, ByVal FromDate As Date, ByVal ToDate As Date, ByVal mworkingdate As Date, ByVal mbranchcode As Short, ByVal userid As String, ByVal terminalid As Integer) As CrystalDecisions.CrystalReports.Engine.ReportDocument
@@ -318,7 +318,7 @@ Partial Public Class clsReport5
             blnData = True
             Return objRep.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetResolutionWiseInstallment", g_modName, True)
+            Throw LANVOVEXError(ex, "GetResolutionWiseInstallment", g_modName, True)
         Finally
             strsql = Nothing
         End Try

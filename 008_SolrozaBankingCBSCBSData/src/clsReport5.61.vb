@@ -237,7 +237,7 @@ Partial Public Class clsReport5
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetEmployeeLoanRegister", g_modName, True)
+            Throw LANVOVEXError(ex, "GetEmployeeLoanRegister", g_modName, True)
         Finally
             strSql = Nothing
         End Try

@@ -206,8 +206,8 @@ Partial Public Class clsReport5
                 Return Nothing
             End If
         Catch ex As Exception
-            ' Every failure surfaces through VSTLError tagged with this method name.
-            Throw VSTLError(ex, "GetCustBaseBalanceReport", g_modName, True)
+            ' Every failure surfaces through LANVOVEXError tagged with this method name.
+            Throw LANVOVEXError(ex, "GetCustBaseBalanceReport", g_modName, True)
         Finally
             mSQlStr = Nothing
         End Try
@@ -254,7 +254,7 @@ Partial Public Class clsReport5
                 blnData = False : Return Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GLPLFinalHeadMappingReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GLPLFinalHeadMappingReport", g_modName, True)
         End Try
     End Function
 
@@ -293,7 +293,7 @@ Partial Public Class clsReport5
                 Return Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GLPLFinalHeadMappingReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GLPLFinalHeadMappingReport", g_modName, True)
         End Try
     End Function
 
@@ -335,14 +335,14 @@ Partial Public Class clsReport5
                 End If
                 clsReport.m_Report.Database.Tables(0).SetDataSource(dtDate)
                 ' These objects are looked up in the first section of PageHeaderArea1 with no
-                ' surrounding catch, so a missing object raises an error through VSTLError.
+                ' surrounding catch, so a missing object raises an error through LANVOVEXError.
                 CType(clsReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtBank"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gStrRepHeader
                 CType(clsReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("ReportTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = iReportTitle
             End If
             blnData = True
             Return clsReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAccountClgExpire", g_modName, True)
+            Throw LANVOVEXError(ex, "GetAccountClgExpire", g_modName, True)
         End Try
     End Function
 

@@ -326,7 +326,7 @@ Partial Public Class clsReport5
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "getSMSEmailDetailReport", g_modName, True)
+            Throw LANVOVEXError(ex, "getSMSEmailDetailReport", g_modName, True)
 
         Finally
 
@@ -480,7 +480,7 @@ Partial Public Class clsReport5
             End If
 
             ' Unlike the alert report, these text objects are set without an inner Try. A missing
-            ' object therefore raises an error through VSTLError.
+            ' object therefore raises an error through LANVOVEXError.
             CType(objReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("RepTitle"), TextObject).Text = strTitle
             CType(objReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtBnkName"), TextObject).Text = gStrRepHeader
             CType(objReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtUseID"), TextObject).Text = userid & " / " & terminalid
@@ -491,7 +491,7 @@ Partial Public Class clsReport5
             Return objReport.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDailyAgentRecPayRep", g_modName, True)
+            Throw LANVOVEXError(ex, "GetDailyAgentRecPayRep", g_modName, True)
         Finally
             cnClose()
         End Try

@@ -51,7 +51,7 @@ Partial Public Class clsReport5
             blnData = True
             Return objRep.m_Report
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetWorkingHousrAlerts", g_modName, True)
+            Throw basGen.LANVOVEXError(ex, "GetWorkingHousrAlerts", g_modName, True)
         End Try
 
     End Function
@@ -224,7 +224,7 @@ Partial Public Class clsReport5
             Return objRep.m_Report
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetProfitabilityStatement", g_modName, True)
+            Throw basGen.LANVOVEXError(ex, "GetProfitabilityStatement", g_modName, True)
         Finally
             ' This also runs after the early Exit Function paths, so the Oracle table is dropped
             ' however the method leaves.

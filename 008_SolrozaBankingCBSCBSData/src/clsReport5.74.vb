@@ -240,9 +240,9 @@ Partial Public Class clsReport5
             GetSBAcInterestNotAppliedRep = rsRep.m_Report
 
         Catch ex As Exception
-            ' Every failure is rethrown through VSTLError with the method name, so callers see one
+            ' Every failure is rethrown through LANVOVEXError with the method name, so callers see one
             ' exception path.
-            Throw VSTLError(ex, "GetSBAcInterestNotAppliedRep", g_modName, True)
+            Throw LANVOVEXError(ex, "GetSBAcInterestNotAppliedRep", g_modName, True)
         End Try
     End Function
     ''' <summary>
@@ -277,7 +277,7 @@ Partial Public Class clsReport5
             GetLoanRepaymentQuery = rsRep.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLoanRepaymentQuery", g_modName, True)
+            Throw LANVOVEXError(ex, "GetLoanRepaymentQuery", g_modName, True)
         End Try
     End Function
     ''' <summary>
@@ -366,7 +366,7 @@ Partial Public Class clsReport5
             GetPMView = rsService.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPMView", g_modName, True)
+            Throw LANVOVEXError(ex, "GetPMView", g_modName, True)
         Finally
             rs = Nothing
             rsService = Nothing
@@ -399,7 +399,7 @@ Partial Public Class clsReport5
             GetPMCharges = rsService.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPMCharges", g_modName, True)
+            Throw LANVOVEXError(ex, "GetPMCharges", g_modName, True)
         Finally
 
             rsService = Nothing

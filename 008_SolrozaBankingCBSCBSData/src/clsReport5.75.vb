@@ -58,9 +58,9 @@ Partial Public Class clsReport5
             blnData = True
             Return objReport.m_Report
         Catch ex As Exception
-            ' Any failure is rethrown through VSTLError, tagged with the method name and
+            ' Any failure is rethrown through LANVOVEXError, tagged with the method name and
             ' g_modName.
-            Throw VSTLError(ex, "GetPMMaster", g_modName, True)
+            Throw LANVOVEXError(ex, "GetPMMaster", g_modName, True)
         Finally
         End Try
     End Function
@@ -119,7 +119,7 @@ Partial Public Class clsReport5
             blnData = True
             Return objReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPMMasterStatus", g_modName, True)
+            Throw LANVOVEXError(ex, "GetPMMasterStatus", g_modName, True)
         Finally
         End Try
     End Function
@@ -177,7 +177,7 @@ Partial Public Class clsReport5
             blnData = True
             Return objReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPMMasterStatus", g_modName, True)
+            Throw LANVOVEXError(ex, "GetPMMasterStatus", g_modName, True)
         Finally
         End Try
     End Function
@@ -235,7 +235,7 @@ Partial Public Class clsReport5
             blnData = True
             Return objReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCRRReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GetCRRReport", g_modName, True)
         End Try
     End Function
 
@@ -264,7 +264,7 @@ Partial Public Class clsReport5
             blnData = True
             Return objReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetATMProfile", g_modName, True)
+            Throw LANVOVEXError(ex, "GetATMProfile", g_modName, True)
         End Try
     End Function
 
@@ -315,7 +315,7 @@ Partial Public Class clsReport5
             blndata = True
             Return objReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetGlBalanceTallySP", g_modName, True)
+            Throw LANVOVEXError(ex, "GetGlBalanceTallySP", g_modName, True)
         End Try
     End Function
 End Class

@@ -82,7 +82,7 @@ Inherits clsCommon
             GetBranchDayendReport = ClsCom.m_Report
         Catch ex As Exception
             ' Any failure is rethrown wrapped with the function name and g_modName.
-            Throw VSTLError(ex, cFuncName, g_modName)
+            Throw LANVOVEXError(ex, cFuncName, g_modName)
         Finally
             ' Only the local references are cleared here; the caller still holds the report object
             ' that was returned.
@@ -237,7 +237,7 @@ Inherits clsCommon
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetLoanProvisionReport", g_modName)
+            Throw LANVOVEXError(ex, "GetLoanProvisionReport", g_modName)
 
         End Try
 
@@ -387,7 +387,7 @@ Inherits clsCommon
             blndata = True
             GetTDSAcEntryRep = ClsCom.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, cFuncName, g_modName)
+            Throw LANVOVEXError(ex, cFuncName, g_modName)
         Finally
             dtTemp = Nothing
             ClsCom = Nothing

@@ -191,7 +191,7 @@ Partial Public Class clsReport5
         Catch ex As Exception
             ' Every other failure is wrapped with the function and module name and then thrown
             ' again.
-            Throw VSTLError(ex, "GetIntReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GetIntReport", g_modName, True)
         End Try
 
     End Function
@@ -291,7 +291,7 @@ Partial Public Class clsReport5
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCashDenomScroll", g_modName, True)
+            Throw LANVOVEXError(ex, "GetCashDenomScroll", g_modName, True)
         End Try
 
     End Function

@@ -76,7 +76,7 @@ Partial Public Class clsReport5
         Try
             ' Dispatch is on the scroll report number, and unknown numbers return Nothing.
             ' CInt(mbranchcode) is passed as the login branch code, so mbranchcode must be numeric
-            ' or the call fails through VSTLError.
+            ' or the call fails through LANVOVEXError.
             Select Case mintScrollRep
                 Case 1, 3
                     ' The export type is always 0 from this route.
@@ -140,7 +140,7 @@ Partial Public Class clsReport5
                     Return Nothing
             End Select
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetScrolls", g_modName, True)
+            Throw basGen.LANVOVEXError(ex, "GetScrolls", g_modName, True)
         End Try
     End Function
 
@@ -263,7 +263,7 @@ Partial Public Class clsReport5
             End If
             Return Nothing
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "", g_modName, True)
+            Throw basGen.LANVOVEXError(ex, "", g_modName, True)
         End Try
     End Function
 

@@ -84,7 +84,7 @@ Partial Public Class ClsReportHO : Inherits clsCommon
             End If
             Return ObjRep.m_Report
         Catch ex1 As Exception
-            Throw basGen.VSTLError(ex1, "ShowNPA", g_modName, True)
+            Throw basGen.LANVOVEXError(ex1, "ShowNPA", g_modName, True)
         Finally
 
             If Not rsRep Is Nothing Then

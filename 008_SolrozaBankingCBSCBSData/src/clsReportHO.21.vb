@@ -95,7 +95,7 @@ Partial Public Class ClsReportHO
             objPara = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ShowState", g_modName, True)
+            Throw LANVOVEXError(ex, "ShowState", g_modName, True)
         Finally
             If Not dtSearchList Is Nothing Then
                 dtSearchList.Clear()
@@ -236,7 +236,7 @@ NextRecord:
             objPara = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ShowRegion", g_modName, True)
+            Throw LANVOVEXError(ex, "ShowRegion", g_modName, True)
         Finally
 
             If Not dtSearchList Is Nothing Then

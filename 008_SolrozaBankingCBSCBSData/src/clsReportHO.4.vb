@@ -66,7 +66,7 @@ Partial Public Class ClsReportHO
             BlnData = True
             getClearingBranchesHO = ReportDoc.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "getClearingBranchesHO", g_modName, True)
+            Throw LANVOVEXError(ex, "getClearingBranchesHO", g_modName, True)
         Finally
             If Not rset Is Nothing Then
                 rset.Clear()
@@ -108,7 +108,7 @@ Partial Public Class ClsReportHO
 
             GetHONPAAlert = ReportDoc.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetHONPAAlert", g_modName, True)
+            Throw LANVOVEXError(ex, "GetHONPAAlert", g_modName, True)
         Finally
             If Not rset Is Nothing Then
                 rset.Clear()

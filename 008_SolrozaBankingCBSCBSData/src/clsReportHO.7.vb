@@ -100,9 +100,9 @@ Partial Public Class ClsReportHO
             End If
 
         Catch ex As Exception
-            ' Errors outside the inner Try blocks are wrapped by VSTLError with the method and
+            ' Errors outside the inner Try blocks are wrapped by LANVOVEXError with the method and
             ' module names and then rethrown.
-            Throw VSTLError(ex, "GetHOPointerTrnRpt", g_modName, True)
+            Throw LANVOVEXError(ex, "GetHOPointerTrnRpt", g_modName, True)
         Finally
             ' The caller's DataTable is cleared and disposed here, even when an error is thrown.
             ' Callers must not reuse the table they passed in.
@@ -170,7 +170,7 @@ Partial Public Class ClsReportHO
             blndata = True
             Return objRpt.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetHOBCTTTransRep", g_modName, True)
+            Throw LANVOVEXError(ex, "GetHOBCTTTransRep", g_modName, True)
 
 
         Finally
@@ -193,7 +193,7 @@ Partial Public Class ClsReportHO
         Dim objRpt As New clsCallReport
 
         Try
-            ' A null dt throws here and is rethrown through VSTLError. An empty dt sets blndata to
+            ' A null dt throws here and is rethrown through LANVOVEXError. An empty dt sets blndata to
             ' False and returns Nothing. Finally still clears and disposes dt on that early exit.
             If dt.Rows.Count <= 0 Then
                 blndata = False
@@ -246,7 +246,7 @@ Partial Public Class ClsReportHO
             blndata = True
             Return objRpt.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetALMBillTypeWiseRep", g_modName, True)
+            Throw LANVOVEXError(ex, "GetALMBillTypeWiseRep", g_modName, True)
 
 
         Finally
@@ -316,7 +316,7 @@ Partial Public Class ClsReportHO
 
             Return objRpt.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetHOBakhtRep", g_modName, True)
+            Throw LANVOVEXError(ex, "GetHOBakhtRep", g_modName, True)
         Finally
 
             If Not objRpt Is Nothing Then objRpt = Nothing
@@ -354,7 +354,7 @@ Partial Public Class ClsReportHO
 
             Return objRpt.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetHOShaheenRep", g_modName, True)
+            Throw LANVOVEXError(ex, "GetHOShaheenRep", g_modName, True)
         Finally
 
             If Not objRpt Is Nothing Then objRpt = Nothing
@@ -419,7 +419,7 @@ Partial Public Class ClsReportHO
 
             Return objrpt.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetHOChangeHistory", g_modName, True)
+            Throw LANVOVEXError(ex, "GetHOChangeHistory", g_modName, True)
         Finally
 
             If Not objrpt Is Nothing Then objrpt = Nothing

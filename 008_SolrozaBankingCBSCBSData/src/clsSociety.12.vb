@@ -665,9 +665,9 @@ Partial Public Class clsSociety
 MenuExit:
         Catch excp As Exception
             ' Every exception from the queries, the layout load or the object lookups ends up
-            ' here. It is handed to VSTLError with the method name and the module name, and
-            ' whatever VSTLError returns is thrown.
-            Throw VSTLError(excp, "DCBSecurityWiseDetailReport", g_modName, True)
+            ' here. It is handed to LANVOVEXError with the method name and the module name, and
+            ' whatever LANVOVEXError returns is thrown.
+            Throw LANVOVEXError(excp, "DCBSecurityWiseDetailReport", g_modName, True)
         End Try
 
     End Function

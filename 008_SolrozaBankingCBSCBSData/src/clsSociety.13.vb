@@ -279,9 +279,9 @@ Partial Public Class clsSociety
             DCBInterestFormat1Report = mCallReports.m_Report
             blnData = True
         Catch ex As Exception
-            ' Any failure, including a malformed purpose list, is rethrown through VSTLError under
+            ' Any failure, including a malformed purpose list, is rethrown through LANVOVEXError under
             ' the name DCBInterestReport.
-            Throw VSTLError(ex, "DCBInterestReport", g_modName, True)
+            Throw LANVOVEXError(ex, "DCBInterestReport", g_modName, True)
         End Try
 
     End Function

@@ -195,7 +195,7 @@ Partial Public Class clsSociety
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "getCheqStockOsReg", g_modName, True)
+            Throw LANVOVEXError(ex, "getCheqStockOsReg", g_modName, True)
         End Try
     End Function
 

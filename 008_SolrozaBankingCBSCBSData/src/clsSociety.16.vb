@@ -164,7 +164,7 @@ Partial Public Class clsSociety
         Catch ex As Exception
             ' The exception is wrapped with the module name and rethrown, so no partial figure is
             ' returned.
-            Throw VSTLError(ex, "getDcbAlrorenRateWiseProduct", g_modName, True)
+            Throw LANVOVEXError(ex, "getDcbAlrorenRateWiseProduct", g_modName, True)
         End Try
 
 

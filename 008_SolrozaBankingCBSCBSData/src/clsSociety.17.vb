@@ -36,7 +36,7 @@ Partial Public Class clsSociety
         dblCurrentIntPaid = 0 : dblCurrInterest = 0 : dblOtherAmount = 0
         Try
             ' The list is rebuilt from parsed numbers before it goes into the IN clauses below. A
-            ' malformed list throws ArgumentException, which the Catch wraps through VSTLError.
+            ' malformed list throws ArgumentException, which the Catch wraps through LANVOVEXError.
             mactype = AccountTypeList(mactype)
             ' The monthly window runs from mTrnDate to the day before mworkingdate, inclusive at
             ' both ends. Rows with crdr above 3 and below 4 form two disjoint groups. Types 21 and
@@ -211,7 +211,7 @@ Partial Public Class clsSociety
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PrepareDataForBackDateBalBook", g_modName, True)
+            Throw LANVOVEXError(ex, "PrepareDataForBackDateBalBook", g_modName, True)
         Finally
             ' dtmain is passed ByVal, so clearing it here leaves the caller's reference intact.
             ' The caller still sees the row changes made above.
@@ -224,7 +224,7 @@ Partial Public Class clsSociety
     ''' <summary>
     ''' Returns Nothing with blnData unchanged when no rows match, or when the report cannot be
     ''' loaded or filled. Errors inside the report setup blocks are caught there and do not reach
-    ''' VSTLError.
+    ''' LANVOVEXError.
     ''' </summary>
     Public Function GetDCBGoldLoanReport(ByRef blnData As Boolean, ByVal mFromDate As Date, _
         ByVal mToDate As Date, ByVal mFromAcno As Double, ByVal mToAcNo As Double, ByVal mSummary As Boolean, _
@@ -284,7 +284,7 @@ Partial Public Class clsSociety
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDCBGoldLoanReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GetDCBGoldLoanReport", g_modName, True)
         Finally
             dtTemp = Nothing
             dtMain = Nothing
@@ -390,7 +390,7 @@ Partial Public Class clsSociety
             blnData = True
             Return objRepData.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDCBStatInRespectofAdvRecoveries", g_modName, True)
+            Throw LANVOVEXError(ex, "GetDCBStatInRespectofAdvRecoveries", g_modName, True)
         End Try
 
     End Function

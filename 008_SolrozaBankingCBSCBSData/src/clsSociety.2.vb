@@ -356,9 +356,9 @@ Partial Public Class clsSociety
 
         Catch ex As Exception
 
-            ' Errors are passed through VSTLError with g_modName as the module name. The
+            ' Errors are passed through LANVOVEXError with g_modName as the module name. The
             ' Finally block below runs before the error reaches the caller.
-            Throw VSTLError(ex, "GetSocietyPartyStatement", Me.g_modName, True)
+            Throw LANVOVEXError(ex, "GetSocietyPartyStatement", Me.g_modName, True)
         Finally
 
 

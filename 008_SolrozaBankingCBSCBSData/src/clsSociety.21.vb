@@ -326,7 +326,7 @@ Partial Public Class clsSociety
                 blnData = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "DCBLoanYearWiseODReport", g_modName, True)
+            Throw LANVOVEXError(ex, "DCBLoanYearWiseODReport", g_modName, True)
         End Try
     End Function
 End Class

@@ -159,9 +159,9 @@ Partial Public Class clsSociety
             End If
 
         Catch f_ex As Exception
-            ' Every failure is rethrown through VSTLError tagged with the method name and
+            ' Every failure is rethrown through LANVOVEXError tagged with the method name and
             ' g_modName. Callers always receive an exception, never a partly built report.
-            Throw VSTLError(f_ex, "DCBLoanYearWiseODReport", g_modName, True)
+            Throw LANVOVEXError(f_ex, "DCBLoanYearWiseODReport", g_modName, True)
         End Try
     End Function
 
@@ -245,7 +245,7 @@ Partial Public Class clsSociety
             blnData = True
 
         Catch f_ex As Exception
-            Throw VSTLError(f_ex, "DCBpropBuilding", g_modName, True)
+            Throw LANVOVEXError(f_ex, "DCBpropBuilding", g_modName, True)
         End Try
     End Function
     ''' <summary>
@@ -310,7 +310,7 @@ Partial Public Class clsSociety
             blnData = True
 
         Catch f_ex As Exception
-            Throw VSTLError(f_ex, "DCBpropBuilding", g_modName, True)
+            Throw LANVOVEXError(f_ex, "DCBpropBuilding", g_modName, True)
         End Try
     End Function
 #End Region
@@ -334,7 +334,7 @@ Partial Public Class clsSociety
                         " And  D.DepositNumber Between " & mFromDepNo & " and " & mToDepNo & " Order By A.Actype, A.Acno, D.DepositNumber"
             GetFDEstimatedInterest = OpenDataTable(strQuery, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFDEstimatedInterest", g_modName, True)
+            Throw LANVOVEXError(ex, "GetFDEstimatedInterest", g_modName, True)
         End Try
     End Function
 
@@ -349,7 +349,7 @@ Partial Public Class clsSociety
             strQuery = "Select CrDr From " & GetTrnMonthTableName(mDepositDate, True) & " Where Acno = " & mAcno & " and DepositNumber = " & mDepNo & " And TrnDate = '" & GetDateStringForSQL(mDepositDate, False) & "'"
             GetCRDRForFDEstimatedInterest = OpenDataTable(strQuery, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCRDRForFDEstimatedInterest", g_modName, True)
+            Throw LANVOVEXError(ex, "GetCRDRForFDEstimatedInterest", g_modName, True)
         End Try
     End Function
 
@@ -369,7 +369,7 @@ Partial Public Class clsSociety
             End If
             FDEstimatedInterestReport = objCallReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "FDEstimatedInterestReport", g_modName, True)
+            Throw LANVOVEXError(ex, "FDEstimatedInterestReport", g_modName, True)
         End Try
     End Function
     Public Function GetCustListForSociety() As DataTable
@@ -380,7 +380,7 @@ Partial Public Class clsSociety
             strQuery = "select code as alphacode,Name as AccountName, Code from Customer where BaseType in (" & 6 & ") order by code"
             GetCustListForSociety = OpenDataTable(strQuery, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCustListForSociety", g_modName, True)
+            Throw LANVOVEXError(ex, "GetCustListForSociety", g_modName, True)
         End Try
     End Function
 #End Region

@@ -59,7 +59,7 @@ Partial Public Class clsSociety
                                        " and br.BranchCode  =" & BranchId & " order by br.acno", "", True)
             End If
         Catch exp As Exception
-            Throw VSTLError(exp, "GetGLPLAccountForDepositMap", g_modName, True)
+            Throw LANVOVEXError(exp, "GetGLPLAccountForDepositMap", g_modName, True)
         End Try
     End Function
 
@@ -70,7 +70,7 @@ Partial Public Class clsSociety
             strReqQry = "Select Code as AlphaCode, Name as AccountName, Code From Customer where BaseType = " & BaseType.SOCIETYAC & " Order By Code"
             Return OpenDataTable(strReqQry, "", True)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetSocietyCustomerList", g_modName, True)
+            Throw LANVOVEXError(exp, "GetSocietyCustomerList", g_modName, True)
         End Try
     End Function
     Public Function GetDepositMap() As DataTable
@@ -80,7 +80,7 @@ Partial Public Class clsSociety
             strReqQry = "select grpcode,grpname from depositmainmap order by grpcode"
             Return OpenDataTable(strReqQry, "", True)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetDepositMap", g_modName, True)
+            Throw LANVOVEXError(exp, "GetDepositMap", g_modName, True)
         End Try
     End Function
 
@@ -101,7 +101,7 @@ Partial Public Class clsSociety
 
             Return OpenDataTable(strSQL, "", True)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetLoanTypeHeader", g_modName, True)
+            Throw LANVOVEXError(exp, "GetLoanTypeHeader", g_modName, True)
         End Try
     End Function
 
@@ -141,7 +141,7 @@ Partial Public Class clsSociety
 
             Return OpenDataTable(strSQL, "", True)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetPurpose", g_modName, True)
+            Throw LANVOVEXError(exp, "GetPurpose", g_modName, True)
         End Try
 
     End Function

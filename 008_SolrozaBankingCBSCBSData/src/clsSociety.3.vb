@@ -54,7 +54,7 @@ Partial Public Class clsSociety
     End Function
 
     ''' <summary>
-    ''' Runs the given query as it stands. Errors are rethrown through VSTLError tagged with this
+    ''' Runs the given query as it stands. Errors are rethrown through LANVOVEXError tagged with this
     ''' class, and mTableName is not used.
     ''' </summary>
     Public Function GetListByQuery(ByVal StrQuery As String, Optional ByVal mTableName As String = "") As DataTable
@@ -62,7 +62,7 @@ Partial Public Class clsSociety
         Try
             tblVouchers = OpenDataTable(StrQuery, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByQuery", "clsSociety", True)
+            Throw LANVOVEXError(ex, "GetListByQuery", "clsSociety", True)
         End Try
         Return tblVouchers
     End Function
@@ -151,7 +151,7 @@ Partial Public Class clsSociety
                 GetClosingBalanceRegister = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetClosingBalanceRegister", g_modName, True)
+            Throw LANVOVEXError(ex, "GetClosingBalanceRegister", g_modName, True)
         End Try
     End Function
     ''' <summary>
@@ -309,7 +309,7 @@ Partial Public Class clsSociety
                 GetDCBCreditDebitTrn = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDCBCreditDebitTrn", g_modName, True)
+            Throw LANVOVEXError(ex, "GetDCBCreditDebitTrn", g_modName, True)
         End Try
     End Function
     ''' <summary>
@@ -381,7 +381,7 @@ Partial Public Class clsSociety
                     GetDCBSubsidiaryDayBook = objclass.m_Report
 
                 Catch ex As Exception
-                    Throw VSTLError(ex, "GetDCBSubsidiaryDayBook", g_modName, True)
+                    Throw LANVOVEXError(ex, "GetDCBSubsidiaryDayBook", g_modName, True)
                 End Try
             End If
 

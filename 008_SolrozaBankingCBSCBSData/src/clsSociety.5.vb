@@ -93,7 +93,7 @@ Partial Public Class clsSociety
             GetDCBPurposeWiseRegister = clsReport.m_Report
             blnData = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDCBPurposeWiseRegister", g_modName, True)
+            Throw LANVOVEXError(ex, "GetDCBPurposeWiseRegister", g_modName, True)
         End Try
     End Function
 
@@ -415,7 +415,7 @@ Partial Public Class clsSociety
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDCBDCRRegister", g_modName, True)
+            Throw LANVOVEXError(ex, "GetDCBDCRRegister", g_modName, True)
         End Try
     End Function
 

@@ -64,7 +64,7 @@ Partial Public Class clsSociety
             Catch ex As Exception
             End Try
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDCBLoanPurposeRegister", g_modName, True)
+            Throw LANVOVEXError(ex, "GetDCBLoanPurposeRegister", g_modName, True)
         End Try
     End Function
 
@@ -167,7 +167,7 @@ Partial Public Class clsSociety
             Catch ex As Exception
             End Try
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDCBLoanAdvancePurposeRegister", g_modName, True)
+            Throw LANVOVEXError(ex, "GetDCBLoanAdvancePurposeRegister", g_modName, True)
         End Try
 
     End Function
@@ -214,7 +214,7 @@ Partial Public Class clsSociety
                 Return mReport.m_Report
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDCBPeriodWiseClassificationRegister", g_modName, True)
+            Throw LANVOVEXError(ex, "GetDCBPeriodWiseClassificationRegister", g_modName, True)
         End Try
     End Function
 

@@ -336,7 +336,7 @@ Partial Public Class clsSociety
         End If
 
         ' The Oracle CREATE above ran before this Try. A failure there reaches the caller
-        ' unwrapped, not through VSTLError.
+        ' unwrapped, not through LANVOVEXError.
         Try
 
             If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
@@ -415,9 +415,9 @@ Partial Public Class clsSociety
                 blnData = True
             End If
         Catch ex As Exception
-            ' Every failure inside the Try is rethrown wrapped by VSTLError with this method's
+            ' Every failure inside the Try is rethrown wrapped by LANVOVEXError with this method's
             ' name, so callers see that error rather than the raw database exception.
-            Throw VSTLError(ex, "DCBLoanYearWiseODReport", g_modName, True)
+            Throw LANVOVEXError(ex, "DCBLoanYearWiseODReport", g_modName, True)
         End Try
     End Function
 

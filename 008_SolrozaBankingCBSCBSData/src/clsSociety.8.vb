@@ -145,7 +145,7 @@ Partial Public Class clsSociety
         Catch ex As Exception
             ' Every failure, including missing report objects or sections in the template, is
             ' rethrown with the method name and g_modName.
-            Throw VSTLError(ex, "DCBLoanAcSystem", g_modName, True)
+            Throw LANVOVEXError(ex, "DCBLoanAcSystem", g_modName, True)
         End Try
     End Function
     ''' <summary>
@@ -176,7 +176,7 @@ Partial Public Class clsSociety
             CType(rptObj.m_Report.ReportDefinition.ReportObjects("txtSelection"), TextObject).Text = "Acno Between " & mFromNo & " - " & mToNo
             DCBVehicleLoanTypeWiseReport = rptObj.m_Report : blnData = True
         Catch ex As Exception
-            Throw VSTLError(ex, "DCBVehicleLoanTypeWiseReport", g_modName, True)
+            Throw LANVOVEXError(ex, "DCBVehicleLoanTypeWiseReport", g_modName, True)
         End Try
     End Function
     ''' <summary>
@@ -205,7 +205,7 @@ Partial Public Class clsSociety
             CType(rptObj.m_Report.ReportDefinition.ReportObjects("txtSelection"), TextObject).Text = "Acno Between " & mFromNo & " - " & mToNo
             DCBPremisesSecurityWiseReport = rptObj.m_Report : blnData = True
         Catch ex As Exception
-            Throw VSTLError(ex, "DCBPremisesSecurityWiseReport", g_modName, True)
+            Throw LANVOVEXError(ex, "DCBPremisesSecurityWiseReport", g_modName, True)
         End Try
     End Function
     ''' <summary>
@@ -372,7 +372,7 @@ Partial Public Class clsSociety
             CType(rptObj.m_Report.ReportDefinition.ReportObjects("txtSelection"), TextObject).Text = "Date Between " & mFromDate.ToString("dd/MM/yyyy") & " - " & mToDate.ToString("dd/MM/yyyy")
             DCBGenderWiseDepositReport = rptObj.m_Report : blnData = True
         Catch ex As Exception
-            Throw VSTLError(ex, "DCBGenderWiseDepositReport", g_modName, True)
+            Throw LANVOVEXError(ex, "DCBGenderWiseDepositReport", g_modName, True)
         End Try
     End Function
 

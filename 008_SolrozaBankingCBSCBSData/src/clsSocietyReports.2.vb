@@ -71,7 +71,7 @@ Partial Public Class clsSociety
             blnData = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDCBPeriodWiseDeposit", g_modName, True)
+            Throw LANVOVEXError(ex, "GetDCBPeriodWiseDeposit", g_modName, True)
         End Try
     End Function
     Private Function GetAmount(ByVal test As DataTable, ByVal FSlab As Integer, ByVal SSlab As Integer, ByVal ID As Integer) As Double
@@ -218,7 +218,7 @@ Partial Public Class clsSociety
             blnData = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDCBPurposeWiseRegister", g_modName, True)
+            Throw LANVOVEXError(ex, "GetDCBPurposeWiseRegister", g_modName, True)
         End Try
     End Function
     Public Function GetDCBRateWiseProduct(ByRef blnData As Boolean, ByVal mUserId As String, ByVal mTerminalId As Integer, ByVal mBranchId As Integer, ByVal mWorkingDate As DateTime, ByVal mAcType As String, ByVal reporttype As Integer) As CrystalDecisions.CrystalReports.Engine.ReportDocument
@@ -283,7 +283,7 @@ Partial Public Class clsSociety
             blnData = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDCBPurposeWiseRegister", g_modName, True)
+            Throw LANVOVEXError(ex, "GetDCBPurposeWiseRegister", g_modName, True)
         End Try
     End Function
 

@@ -53,9 +53,9 @@ Partial Public Class clsVELTAZOReport
             End If
 
         Catch ex As Exception
-            ' Failures are not swallowed. They are rethrown through VSTLError, tagged with the
+            ' Failures are not swallowed. They are rethrown through LANVOVEXError, tagged with the
             ' method and module name.
-            Throw VSTLError(ex, "GetLBR3U3Statement", g_modName, True)
+            Throw LANVOVEXError(ex, "GetLBR3U3Statement", g_modName, True)
         End Try
     End Function
 
@@ -83,7 +83,7 @@ Partial Public Class clsVELTAZOReport
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLBR3Statement", g_modName, True)
+            Throw LANVOVEXError(ex, "GetLBR3Statement", g_modName, True)
         End Try
     End Function
 
@@ -111,7 +111,7 @@ Partial Public Class clsVELTAZOReport
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLoanToDepositMobilesed", g_modName, True)
+            Throw LANVOVEXError(ex, "GetLoanToDepositMobilesed", g_modName, True)
         End Try
     End Function
 
@@ -139,7 +139,7 @@ Partial Public Class clsVELTAZOReport
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPrioritySectorAdvance", g_modName, True)
+            Throw LANVOVEXError(ex, "GetPrioritySectorAdvance", g_modName, True)
         End Try
     End Function
 
@@ -236,7 +236,7 @@ Partial Public Class clsVELTAZOReport
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDCBNPAReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GetDCBNPAReport", g_modName, True)
         End Try
     End Function
 
@@ -316,7 +316,7 @@ Partial Public Class clsVELTAZOReport
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAssetInsuranceRegister", g_modName, True)
+            Throw LANVOVEXError(ex, "GetAssetInsuranceRegister", g_modName, True)
         End Try
     End Function
 
@@ -381,7 +381,7 @@ Partial Public Class clsVELTAZOReport
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetServiceAreaDisbReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GetServiceAreaDisbReport", g_modName, True)
         End Try
     End Function
 
@@ -410,7 +410,7 @@ Partial Public Class clsVELTAZOReport
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSundryDepositAccount", g_modName, True)
+            Throw LANVOVEXError(ex, "GetSundryDepositAccount", g_modName, True)
         End Try
     End Function
 

@@ -46,7 +46,7 @@ Partial Public Class clsVELTAZOReport
                 blnData = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSuspenseAccountDetail", g_modName, True)
+            Throw LANVOVEXError(ex, "GetSuspenseAccountDetail", g_modName, True)
         End Try
 
     End Function
@@ -77,7 +77,7 @@ Partial Public Class clsVELTAZOReport
                 blnData = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetQuarterlyReturnOnProtestedBill", g_modName, True)
+            Throw LANVOVEXError(ex, "GetQuarterlyReturnOnProtestedBill", g_modName, True)
         End Try
 
     End Function
@@ -108,7 +108,7 @@ Partial Public Class clsVELTAZOReport
                 blnData = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetHeadOfAccountDetail", g_modName, True)
+            Throw LANVOVEXError(ex, "GetHeadOfAccountDetail", g_modName, True)
         End Try
 
     End Function
@@ -139,7 +139,7 @@ Partial Public Class clsVELTAZOReport
                 blnData = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetChargesAccountDetail", g_modName, True)
+            Throw LANVOVEXError(ex, "GetChargesAccountDetail", g_modName, True)
         End Try
 
     End Function
@@ -181,7 +181,7 @@ Partial Public Class clsVELTAZOReport
                 blnData = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPLChargesDetail", g_modName, True)
+            Throw LANVOVEXError(ex, "GetPLChargesDetail", g_modName, True)
         End Try
 
     End Function
@@ -189,14 +189,14 @@ Partial Public Class clsVELTAZOReport
     ''' <summary>
     ''' Runs the caller's statement unchanged with the same 180 timeout used for the temp-table
     ''' builds. The caller is responsible for the SQL text and its quoting. Any failure is rethrown
-    ''' through VSTLError.
+    ''' through LANVOVEXError.
     ''' </summary>
     Public Function ExecuteInsertQuery(ByVal mStr As String)
         Try
             ExecuteQuery(mStr, True, 180)
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "ExecuteInsertQuery", g_modName, True)
+            Throw LANVOVEXError(ex, "ExecuteInsertQuery", g_modName, True)
         End Try
 
     End Function
@@ -342,7 +342,7 @@ Partial Public Class clsVELTAZOReport
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDCBNPAReport", g_modName, True)
+            Throw LANVOVEXError(ex, "GetDCBNPAReport", g_modName, True)
         Finally
             ' The name starts as "" so that a failure before it is built never tries to drop a
             ' table. The drop runs on success, on an empty result and on error.
@@ -466,7 +466,7 @@ Partial Public Class clsVELTAZOReport
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDCBIBITRegister", g_modName, True)
+            Throw LANVOVEXError(ex, "GetDCBIBITRegister", g_modName, True)
         Finally
             If strTempTab.Trim.Length <> 0 Then DropTableExist(strTempTab, True)
         End Try

@@ -108,7 +108,7 @@ Partial Public Class clsVELTAZOReport
             Return dtList
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAuthorityList", g_modName, True)
+            Throw LANVOVEXError(ex, "GetAuthorityList", g_modName, True)
         End Try
     End Function
 

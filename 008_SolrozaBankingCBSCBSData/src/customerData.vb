@@ -33,7 +33,7 @@ Public Class dCreditRatePattern
             Return OpenDataTable(sQuery, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
 
     End Function
@@ -49,7 +49,7 @@ Public Class dCreditRatePattern
             Return OpenDataTable(sQuery, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDescForPatternNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetDescForPatternNo", gModuleName, True)
         End Try
 
     End Function
@@ -65,7 +65,7 @@ Public Class dCreditRatePattern
             Return OpenDataTable(sQuery, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAllRecordForPatternNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAllRecordForPatternNo", gModuleName, True)
         End Try
 
     End Function
@@ -77,7 +77,7 @@ Public Class dCreditRatePattern
             Return UpdateDataTable(dt, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
 
     End Function
@@ -94,7 +94,7 @@ Public Class dCreditRatePattern
             Return OpenDataTable(sQuery, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByConditional", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByConditional", gModuleName, True)
         End Try
 
     End Function
@@ -107,7 +107,7 @@ Public Class dCreditRatePattern
             Return ExecuteScalar("select " & GetIsNullForSQL() & "(CrPatternCompWithCust,0) from bankparameters", True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCreditPatternCompWithCust", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCreditPatternCompWithCust", gModuleName, True)
         End Try
 
     End Function
@@ -137,7 +137,7 @@ Public Class dCreditRatePattern
             Return OpenDataTable(sQuery, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForCreditPattern", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForCreditPattern", gModuleName, True)
         End Try
 
     End Function
@@ -200,7 +200,7 @@ Public Class dCreditRatePattern
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
 
     End Function
@@ -218,7 +218,7 @@ Public Class dCreditRatePattern
             Return OpenDataTable(sQuery, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetValidPatternList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetValidPatternList", gModuleName, True)
         End Try
 
     End Function
@@ -288,7 +288,7 @@ Public Class dCreditRatePattern
             Return OpenDataTable(sQuery, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetValidPatternList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetValidPatternList", gModuleName, True)
         End Try
 
     End Function
@@ -305,7 +305,7 @@ Public Class dCreditRatePattern
             End If
             Return OpenDataTable(_sb.ToString, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetValidPatternList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetValidPatternList", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -403,7 +403,7 @@ Public Class dCreditRatePattern
 
             Return OpenDataTable(objSb.ToString(), TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListOfAcForRateChange", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListOfAcForRateChange", gModuleName, True)
         End Try
     End Function
 End Class
@@ -428,7 +428,7 @@ Public Class dCTSTransactions
             Return OpenDataTable(sQuery, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAuto", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByAuto", gModuleName, True)
         End Try
     End Function
 
@@ -452,7 +452,7 @@ Public Class dCTSTransactions
             Return UpdateDataTable(dt, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
 
     End Function
@@ -463,7 +463,7 @@ Public Class dCTSTransactions
             If IsDBNull(_obj) OrElse _obj = 0 Then Return False
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "IsFileIdDuplicate", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsFileIdDuplicate", gModuleName, True)
         End Try
     End Function
 
@@ -479,7 +479,7 @@ Public Class dCTSTransactions
                 Return OpenDataTable("Select top 1 FileId,SequenceId,GeneratedFileName,GeneratedTime,Opr from CTSFilIdSequenceid order by FileId desc,SequenceId desc", "CTSFilIdSequenceId", True)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLastRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetLastRecord", gModuleName, True)
         End Try
     End Function
 
@@ -487,7 +487,7 @@ Public Class dCTSTransactions
         Try
             Return UpdateDataTable(dt, "Select FileId,SequenceId,GeneratedFileName,GeneratedTime,Opr from CTSFilIdSequenceid", False)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateCTSFilIdSequenceid", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateCTSFilIdSequenceid", gModuleName, True)
         End Try
     End Function
 
@@ -504,7 +504,7 @@ Public Class dCTSTransactions
                          " order by cts.auto desc")
             Return OpenDataTable(objSb.ToString, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDetailsInwardReturnAscii", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetDetailsInwardReturnAscii", gModuleName, True)
         Finally
             objSb.Length = 0 : objSb = Nothing
         End Try
@@ -530,7 +530,7 @@ Public Class dCTSImages
             Return OpenDataTable(sQuery, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAuto", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByAuto", gModuleName, True)
         End Try
     End Function
 
@@ -540,7 +540,7 @@ Public Class dCTSImages
             Return UpdateDataTable(dt, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
 
     End Function

@@ -15,7 +15,7 @@ Public Class dALERTMaster
             End If
             Return OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -36,7 +36,7 @@ Public Class dALERTMaster
             Next
             Return UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
  
@@ -50,7 +50,7 @@ Public Class dALERTMaster
             SqlStr = "select * from AlertMaster where status <> 9  "
             Return OpenDataTable(SqlStr, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 

@@ -64,7 +64,7 @@ Partial Public Class dALM
                 End If
             Next
         Catch ex As Exception
-            Throw VSTLError(ex, "BillsALMRowHead", gModuleName, True)
+            Throw LANVOVEXError(ex, "BillsALMRowHead", gModuleName, True)
         End Try
     End Sub
     ''' <summary>
@@ -115,7 +115,7 @@ Partial Public Class dALM
                 End If
             Next
         Catch ex As Exception
-            Throw VSTLError(ex, "BillsALMColHead", gModuleName, True)
+            Throw LANVOVEXError(ex, "BillsALMColHead", gModuleName, True)
         End Try
     End Sub
 
@@ -128,7 +128,7 @@ Partial Public Class dALM
             dt = OpenDataTable(strSQL, dt, TableName, True)
             GetALMRepMasterList = dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetALMRepMastList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetALMRepMastList", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -180,7 +180,7 @@ Partial Public Class dALM
             End If
             GetDataUpdateALMRepMast = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDataUpdateALMRepMast", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetDataUpdateALMRepMast", gModuleName, True)
         End Try
     End Function
 
@@ -201,7 +201,7 @@ Partial Public Class dALM
                 GetNewALMRepNo = 1
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNewALMRepNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNewALMRepNo", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -218,7 +218,7 @@ Partial Public Class dALM
             ExecuteQuery("delete from almrepmaster where almrepno = " + lngALMRepMasterNo.ToString, True, 180)
             GetDeleteALMRepMaster = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDeleteALMRepMaster", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetDeleteALMRepMaster", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -236,7 +236,7 @@ Partial Public Class dALM
             dt = OpenDataTable(strSQL, dt, TableName, True)
             GetALMMapingList = dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetALMMAppingList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetALMMAppingList", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -331,7 +331,7 @@ Partial Public Class dALM
             End If
             GetALMMapingInsertUpdate = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetALMMappingInsertUpdate", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetALMMappingInsertUpdate", gModuleName, True)
         End Try
     End Function
 End Class

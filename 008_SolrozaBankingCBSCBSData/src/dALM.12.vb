@@ -81,7 +81,7 @@ Partial Public Class dALM
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetALMMappingInsertUpdate", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetALMMappingInsertUpdate", gModuleName, True)
         End Try
     End Function
 
@@ -96,7 +96,7 @@ Partial Public Class dALM
             ExecuteQuery(strSQL, True, 180)
             GetALMMapingDelete = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetALMMAppingdelete", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetALMMAppingdelete", gModuleName, True)
         End Try
     End Function
 
@@ -111,7 +111,7 @@ Partial Public Class dALM
             Return dt
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetALMNotelist", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetALMNotelist", gModuleName, True)
         End Try
     End Function
 
@@ -146,7 +146,7 @@ Partial Public Class dALM
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetALMReportInsert", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetALMReportInsert", gModuleName, True)
 
 
         Finally
@@ -216,7 +216,7 @@ Partial Public Class dALM
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetALMNoteInsert", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetALMNoteInsert", gModuleName, True)
         Finally
             dt = Nothing
         End Try
@@ -232,7 +232,7 @@ Partial Public Class dALM
             GetALMReportDelete = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetALMReportNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetALMReportNo", gModuleName, True)
         End Try
     End Function
 
@@ -304,7 +304,7 @@ Partial Public Class dALM
             blndata = True
             GetALMReport = Rpt.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetALMReport", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetALMReport", gModuleName, True)
 
         Finally
             dtSchedule = Nothing

@@ -165,7 +165,7 @@ Partial Public Class dALM
 			rsALMRep = Nothing
 			Exit Function
 		Catch ex As Exception
-			Throw VSTLError(ex, "getAutoEntry", gModuleName, True)
+			Throw LANVOVEXError(ex, "getAutoEntry", gModuleName, True)
 		End Try
 	End Function
 	
@@ -188,7 +188,7 @@ Partial Public Class dALM
 					vntTotalString = vntTotalString & " "
 					vntTotalString = vntTotalString & "("
 					' Each segment must hold a ':' or indexing the second part throws, which is
-					' rethrown through VSTLError.
+					' rethrown through LANVOVEXError.
 					vntTotalString = vntTotalString & " C.acno between " & vntDemandDepSpecExcluded(0) & " and " & vntDemandDepSpecExcluded(1)
 				Else
 					vntTotalString = vntTotalString & " or C.acno between " & vntDemandDepSpecExcluded(0) & " and " & vntDemandDepSpecExcluded(1)
@@ -199,7 +199,7 @@ Partial Public Class dALM
 			End If
 			Return vntTotalString
 		Catch ex As Exception
-			Throw VSTLError(ex, "ProcAcNoString", gModuleName, True)
+			Throw LANVOVEXError(ex, "ProcAcNoString", gModuleName, True)
 		Finally
 			vntOtherSpecExcluded = Nothing
 			vntDemandDepSpecExcluded = Nothing

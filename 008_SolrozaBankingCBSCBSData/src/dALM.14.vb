@@ -235,7 +235,7 @@ Partial Public Class dALM
             Next
             getDepositRec = True
         Catch ex As Exception
-            Throw VSTLError(ex, "ProcAcNoString", gModuleName, True)
+            Throw LANVOVEXError(ex, "ProcAcNoString", gModuleName, True)
         Finally
             Rs_ALM = Nothing
             Rs_Rep = Nothing

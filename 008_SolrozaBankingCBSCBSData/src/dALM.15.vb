@@ -52,7 +52,7 @@ Partial Public Class dALM
             Return AmtStr
 
         Catch ex As Exception
-            Throw VSTLError(ex, "MakeAmtStr", gModuleName, True)
+            Throw LANVOVEXError(ex, "MakeAmtStr", gModuleName, True)
         End Try
     End Function
 
@@ -92,7 +92,7 @@ Partial Public Class dALM
             End If
             Return varReturnStr
         Catch ex As Exception
-            Throw VSTLError(ex, "AcnoStr", gModuleName, True)
+            Throw LANVOVEXError(ex, "AcnoStr", gModuleName, True)
         End Try
     End Function
 
@@ -121,7 +121,7 @@ Partial Public Class dALM
             End If
             Return varReturnStr
         Catch ex As Exception
-            Throw VSTLError(ex, "AcnoLoanStr", gModuleName, True)
+            Throw LANVOVEXError(ex, "AcnoLoanStr", gModuleName, True)
         Finally
             varAcForm = Nothing
             varAcForm1 = Nothing
@@ -366,7 +366,7 @@ Partial Public Class dALM
             odtALM = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "getLoanRec", gModuleName, True)
+            Throw LANVOVEXError(ex, "getLoanRec", gModuleName, True)
         End Try
     End Function
 

@@ -244,7 +244,7 @@ ExitRoutine:
         Catch ex As Exception
             ' Errors are rethrown rather than turned into a False result, so False means only that
             ' a save failed.
-            Throw VSTLError(ex, "getCCODRec", gModuleName, True)
+            Throw LANVOVEXError(ex, "getCCODRec", gModuleName, True)
         Finally
             rsALMMapping = Nothing
             rs = Nothing

@@ -312,7 +312,7 @@ Partial Public Class dALM
             blndata = True
             Return rcl.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetALMFDPreiodAmt", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetALMFDPreiodAmt", gModuleName, True)
         End Try
     End Function
 

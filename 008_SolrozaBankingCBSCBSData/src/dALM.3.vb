@@ -106,7 +106,7 @@ Partial Public Class dALM
 
         Catch ex As Exception
             ' Passes the exception with the method and module name and throws the result.
-            Throw VSTLError(ex, "MakeRowHead", gModuleName, True)
+            Throw LANVOVEXError(ex, "MakeRowHead", gModuleName, True)
         End Try
 
     End Sub
@@ -173,7 +173,7 @@ Partial Public Class dALM
             Next
 
         Catch ex As Exception
-            Throw VSTLError(ex, "MakecolHead", gModuleName, True)
+            Throw LANVOVEXError(ex, "MakecolHead", gModuleName, True)
         End Try
 
     End Sub

@@ -109,7 +109,7 @@ Partial Public Class dALM
             End If
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "MakeAmountString", gModuleName, True)
+            Throw LANVOVEXError(ex, "MakeAmountString", gModuleName, True)
         End Try
     End Function
 

@@ -79,7 +79,7 @@ Partial Public Class dALM
             Next
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "RowHeadRatePeriod", gModuleName, True)
+            Throw LANVOVEXError(ex, "RowHeadRatePeriod", gModuleName, True)
         End Try
     End Function
 
@@ -156,7 +156,7 @@ Partial Public Class dALM
             Next
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "COlHeadRatePeriod", gModuleName, True)
+            Throw LANVOVEXError(ex, "COlHeadRatePeriod", gModuleName, True)
         End Try
     End Function
 

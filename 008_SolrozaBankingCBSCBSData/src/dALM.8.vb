@@ -997,7 +997,7 @@ NEXT_SELACT:
         Catch ex As Exception
             ' Any failure is wrapped with SOURCE and the module name and thrown again; nothing is
             ' returned.
-            Throw basGen.VSTLError(ex, SOURCE, gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, SOURCE, gModuleName, True)
         Finally
             ' Runs on every exit, including errors and early returns. SetDataSource received the
             ' DataTable itself, so the report keeps its rows after these tables are dropped.

@@ -76,7 +76,7 @@ Partial Public Class dALM
             End Select
         Catch ex As Exception
             ' The error is rethrown wrapped with the method and module name.
-            Throw VSTLError(ex, "LoanRowHead", gModuleName,True)
+            Throw LANVOVEXError(ex, "LoanRowHead", gModuleName,True)
         End Try
     End Sub
 
@@ -138,7 +138,7 @@ Partial Public Class dALM
                     ColHead(ind) = "More than " & ArrCol(ind - 1)
             End Select
         Catch ex As Exception
-            Throw VSTLError(ex, "LoanColHead", gModuleName,True)
+            Throw LANVOVEXError(ex, "LoanColHead", gModuleName,True)
         End Try
     End Sub
 

@@ -5,7 +5,7 @@ Partial Public Class dALM
     Inherits DataCommon
 
     ''' <summary>
-    ''' Passed to VSTLError with the method name when wrapping exceptions.
+    ''' Passed to LANVOVEXError with the method name when wrapping exceptions.
     ''' </summary>
     Protected Const gModuleName As String = "Solroza.Banking.CBS.CBSData.dALM"
     Protected Const TableName As String = "ALM"
@@ -132,7 +132,7 @@ Partial Public Class dALM
             End If
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetALMAcTypeWise", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetALMAcTypeWise", gModuleName, True)
         End Try
     End Function
 

@@ -33,7 +33,7 @@ Public Class dAadhaarNumberMapping : Inherits DataCommon
             Dim sQuery As String = dbHelper.GetSelectQuery(TableName) & " where AutoNo = " & pAutoNo
             GetRecord = OpenDataTable(sQuery, TableName, True)
         Catch excp As Exception
-            Throw VSTLError(excp, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetRecord", gModuleName, True)
         End Try
 
     End Function
@@ -49,7 +49,7 @@ Public Class dAadhaarNumberMapping : Inherits DataCommon
             InsertUpdateRecord = UpdateDataTable(dt, True)
         Catch excp As Exception
             InsertUpdateRecord = False
-            Throw VSTLError(excp, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(excp, "InsertUpdateRecord", gModuleName, True)
         End Try
 
     End Function
@@ -80,7 +80,7 @@ Public Class dAadhaarNumberMapping : Inherits DataCommon
             Return OpenDataTable(SQL, "", True)
 
         Catch excp As Exception
-            Throw VSTLError(excp, "GetList", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetList", gModuleName, True)
         End Try
 
     End Function
@@ -147,7 +147,7 @@ Public Class dAadhaarNumberMapping : Inherits DataCommon
 
 
         Catch excp As Exception
-            Throw VSTLError(excp, "UpdateAadhaarDetails", gModuleName, True)
+            Throw LANVOVEXError(excp, "UpdateAadhaarDetails", gModuleName, True)
         End Try
 
     End Function
@@ -226,7 +226,7 @@ Public Class dAadhaarNumberMapping : Inherits DataCommon
                 ' A failed rollback is ignored, so the original exception is the one rethrown.
                 Try : tn.Rollback() : Catch excp2 As Exception : End Try
             End If
-            Throw VSTLError(excp, "GetListForMapperFileGeneration", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetListForMapperFileGeneration", gModuleName, True)
 
         Finally
 
@@ -323,7 +323,7 @@ Public Class dAadhaarNumberMapping : Inherits DataCommon
             If blnTransStarted Then
                 Try : tn.Rollback() : Catch excp2 As Exception : End Try
             End If
-            Throw VSTLError(excp, "GetListForReturnFileGeneration", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetListForReturnFileGeneration", gModuleName, True)
         Finally
 
             'Closing cn object
@@ -363,7 +363,7 @@ Public Class dAadhaarNumberMapping : Inherits DataCommon
             Return OpenDataTable(sQuery, "", True)
 
         Catch excp As Exception
-            Throw VSTLError(excp, "GetListForAuthorisation", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetListForAuthorisation", gModuleName, True)
         End Try
 
     End Function
@@ -413,7 +413,7 @@ Public Class dAadhaarNumberMapping : Inherits DataCommon
 
             Return True
         Catch excp As Exception
-            Throw VSTLError(excp, "UpdateRecordForAuthorise", gModuleName, True)
+            Throw LANVOVEXError(excp, "UpdateRecordForAuthorise", gModuleName, True)
         End Try
 
     End Function
@@ -443,7 +443,7 @@ Public Class dAadhaarNumberMapping : Inherits DataCommon
             Return OpenDataTable(SQL, "", True)
 
         Catch excp As Exception
-            Throw VSTLError(excp, "GetListForAuthoDisplay", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetListForAuthoDisplay", gModuleName, True)
         End Try
 
     End Function
@@ -469,7 +469,7 @@ Public Class dAadhaarNumberMapping : Inherits DataCommon
 
             GetAccountMappeToAadhaarNo = CLng(objAcno)
         Catch excp As Exception
-            Throw VSTLError(excp, "GetAccountMappeToAadhaarNo", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetAccountMappeToAadhaarNo", gModuleName, True)
         End Try
     End Function
 

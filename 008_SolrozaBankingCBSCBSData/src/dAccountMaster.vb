@@ -34,7 +34,7 @@ Public Class dAccountMaster
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMonthMinAndWithBalLimit", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetMonthMinAndWithBalLimit", gModuleName, True)
         Finally
             dt = Nothing
         End Try
@@ -51,7 +51,7 @@ Public Class dAccountMaster
             End If
             Return OpenDataTable(sSql, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     Public Function GetBalanceInterestList(AcNo As Long, AcStatus As Int16, Optional sQuery As String = "") As DataTable
@@ -75,7 +75,7 @@ Public Class dAccountMaster
             End If
             Return OpenDataTable(sSql, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBalanceInterestList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetBalanceInterestList", gModuleName, True)
         End Try
     End Function
     Public Function GetFlexiDetails(AcNo As Long) As DataTable
@@ -101,7 +101,7 @@ Public Class dAccountMaster
             End If
             Return OpenDataTable(sSql, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFlexiDetails", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetFlexiDetails", gModuleName, True)
         End Try
     End Function
 
@@ -109,7 +109,7 @@ Public Class dAccountMaster
         Try
             Return UpdateDataTable(dt)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     Public Function AccountSearch(mAcNo As Int64, ByRef mAmount As Double, ByRef mCustno As Int32) As Boolean
@@ -126,7 +126,7 @@ Public Class dAccountMaster
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "AccountSearch", gModuleName, True)
+            Throw LANVOVEXError(ex, "AccountSearch", gModuleName, True)
         Finally
             dt = Nothing
         End Try
@@ -144,7 +144,7 @@ Public Class dAccountMaster
             dt = OpenDataTable(sSql, TableName)
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRangeOfRecords", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRangeOfRecords", gModuleName, True)
         End Try
     End Function
 
@@ -156,7 +156,7 @@ Public Class dAccountMaster
             dt = OpenDataTable(sSql, TableName)
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcRecordsForChargesApply", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAcRecordsForChargesApply", gModuleName, True)
         End Try
     End Function
     Public Sub GetShadowBalances(AcNo As Long, ByRef ShadowCR As Decimal, ByRef ShadowDR As Decimal)
@@ -186,7 +186,7 @@ Public Class dAccountMaster
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetShadowBalances", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetShadowBalances", gModuleName, True)
         End Try
     End Sub
 
@@ -287,7 +287,7 @@ Public Class dAccountMaster
             ObjDt = Nothing
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkAccountNPA", gModuleName, True)
+            Throw LANVOVEXError(ex, "MarkAccountNPA", gModuleName, True)
         End Try
 
     End Function
@@ -306,7 +306,7 @@ Public Class dAccountMaster
             ExecuteQuery(strsql)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "UnMarkAccountNPA", gModuleName, True)
+            Throw LANVOVEXError(ex, "UnMarkAccountNPA", gModuleName, True)
         End Try
     End Function
 
@@ -321,7 +321,7 @@ Public Class dAccountMaster
             ExecuteQuery(strsql)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkAccountNPAProjected", gModuleName, True)
+            Throw LANVOVEXError(ex, "MarkAccountNPAProjected", gModuleName, True)
         End Try
     End Function
     Public Function UnMarkAccountNPAProjected(ByVal pAcno As Double, ByVal pWorkingDate As Date) As Boolean
@@ -331,7 +331,7 @@ Public Class dAccountMaster
             ExecuteQuery(strsql)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "UnMarkAccountNPAProjected", gModuleName, True)
+            Throw LANVOVEXError(ex, "UnMarkAccountNPAProjected", gModuleName, True)
         End Try
     End Function
 
@@ -379,7 +379,7 @@ Public Class dAccountMaster
             Dim dt As DataTable = OpenDataTable(sSql, TableName)
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNonNPAAcListForDayEnd", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNonNPAAcListForDayEnd", gModuleName, True)
         End Try
     End Function
 
@@ -417,7 +417,7 @@ Public Class dAccountMaster
             Dim dt As DataTable = OpenDataTable(sSql, TableName)
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNPAAcListForDayEnd", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNPAAcListForDayEnd", gModuleName, True)
         End Try
     End Function
 
@@ -436,7 +436,7 @@ Public Class dAccountMaster
             End If
             dt = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNPAAccountCount", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNPAAccountCount", gModuleName, True)
         End Try
     End Function
 
@@ -473,7 +473,7 @@ Public Class dAccountMaster
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOnlyClearBalance", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetOnlyClearBalance", gModuleName, True)
         Finally
             obj = Nothing
         End Try
@@ -714,9 +714,9 @@ Public Class dAccountMaster
             ExecuteQuery(sQuery)
             Return True
         Catch ex As Exception
-            ' The error is passed to VSTLError but not rethrown, so a failure returns False.
+            ' The error is passed to LANVOVEXError but not rethrown, so a failure returns False.
             ' Statements that already ran stay applied.
-            VSTLError(ex, "UpdateCreditDeitTurnOver", gModuleName, True)
+            LANVOVEXError(ex, "UpdateCreditDeitTurnOver", gModuleName, True)
         End Try
     End Function
 
@@ -733,7 +733,7 @@ Public Class dAccountMaster
                 Return Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOnlyOpeningBalance", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetOnlyOpeningBalance", gModuleName, True)
         Finally
             dt = Nothing
         End Try
@@ -747,7 +747,7 @@ Public Class dAccountMaster
             ExecuteQuery(sSql)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFlexiDetails", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetFlexiDetails", gModuleName, True)
         End Try
     End Function
     Public Sub GetTotalBalanceAndCreditAmountForMonth(ByVal pCustNo As Double, ByVal pWorkingDate As Date, ByRef mBalance As Decimal, ByRef mCreditAmount As Decimal, _
@@ -806,7 +806,7 @@ Public Class dAccountMaster
                 mCreditAmount = 0
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTotalBalanceAndCreditAmountForMonth", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetTotalBalanceAndCreditAmountForMonth", gModuleName, True)
         End Try
     End Sub
 
@@ -831,7 +831,7 @@ Public Class dAccountMaster
             strsql = "Update accountmaster set revInterestInd7 =0 where acno =" & dblAcno & " and revInterestInd7 < 0"
             ExecuteQuery(strsql)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateAcInterest", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateAcInterest", gModuleName, True)
         End Try
     End Sub
 
@@ -842,7 +842,7 @@ Public Class dAccountMaster
                                  "  where acno =" & dblAcno
             ExecuteQuery(strsql)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateAcInterest", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateAcInterest", gModuleName, True)
         End Try
     End Sub
     Public Sub UpdateAcLastReceivableRecDate(ByVal dblAcno As Double, ByVal dtReceivableDate As Date)
@@ -851,7 +851,7 @@ Public Class dAccountMaster
                                  "' where acno =" & dblAcno
             ExecuteQuery(strsql)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateAcInterest", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateAcInterest", gModuleName, True)
         End Try
     End Sub
     Public Sub UpdateMinimumBalance(ByVal iBranchCode As Integer, ByVal sAcType As Integer, ByVal eAcType As Integer, _
@@ -903,7 +903,7 @@ Public Class dAccountMaster
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateMinimumBalance", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateMinimumBalance", gModuleName, True)
         End Try
     End Sub
 
@@ -948,7 +948,7 @@ Public Class dAccountMaster
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateMinimumBalance", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateMinimumBalance", gModuleName, True)
         End Try
     End Sub
 
@@ -963,7 +963,7 @@ Public Class dAccountMaster
             sql.Append(" and a.OpeningDate < '" & GetDateStringForSQL(openingDate) & "' ")
             Return OpenDataTable(sql.ToString)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDrInterestEntryData", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetDrInterestEntryData", gModuleName, True)
         Finally
             sql = Nothing
         End Try
@@ -993,7 +993,7 @@ Public Class dAccountMaster
             End If
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateDrInterest", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateDrInterest", gModuleName, True)
         End Try
     End Function
 
@@ -1011,7 +1011,7 @@ Public Class dAccountMaster
             ExecuteQuery(strsql)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "SetInt7ToNull", gModuleName, True)
+            Throw LANVOVEXError(ex, "SetInt7ToNull", gModuleName, True)
         End Try
     End Function
     Public Function GetInt7Amount(ByVal dblacno As Double) As Decimal
@@ -1026,7 +1026,7 @@ Public Class dAccountMaster
                 Return obj
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "SetInt7ToNull", gModuleName, True)
+            Throw LANVOVEXError(ex, "SetInt7ToNull", gModuleName, True)
         Finally
             obj = Nothing
         End Try
@@ -1042,7 +1042,7 @@ Public Class dAccountMaster
                 Return obj
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBaseType", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetBaseType", gModuleName, True)
         Finally
             obj = Nothing
         End Try
@@ -1127,7 +1127,7 @@ Public Class dAccountMaster
 
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDepositExcelFileGenerationdata", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetDepositExcelFileGenerationdata", gModuleName, True)
         Finally
             Try
                 ' The view is dropped even on failure. Errors from the drop are ignored so the
@@ -1168,7 +1168,7 @@ Public Class dAccountMaster
             End If
             Return obj
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTodaysCreditTotal", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetTodaysCreditTotal", gModuleName, True)
         End Try
     End Function
 
@@ -1184,7 +1184,7 @@ Public Class dAccountMaster
             End If
             Return obj
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTodaysDebitTotal", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetTodaysDebitTotal", gModuleName, True)
         End Try
     End Function
 
@@ -1198,7 +1198,7 @@ Public Class dAccountMaster
                     & "(drinterest,0)=0 and " & GetIsNullForSQL() & "(penalinterestind7 , 0 )= 0 and a.branchcode = " & pBranchCode & "  order by a.acno "
             Return OpenDataTable(strsql)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAccountsWithZeroBalForClose", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAccountsWithZeroBalForClose", gModuleName, True)
         End Try
     End Function
     Public Function GetPigmyAcWithZeroBalForClose(ByVal pAcType As Integer, ByVal pBranchCode As Integer, Optional ByVal pForcloseDep As Boolean = False) As DataTable
@@ -1220,7 +1220,7 @@ Public Class dAccountMaster
 
             Return OpenDataTable(strsql)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPigmyAcWithZeroBalForClose", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetPigmyAcWithZeroBalForClose", gModuleName, True)
         End Try
     End Function
     Public Function GetNPACode(ByVal AcNo As Long) As Int16
@@ -1235,7 +1235,7 @@ Public Class dAccountMaster
             End If
             Return CShort(CDec(obj))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNPACode", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNPACode", gModuleName, True)
         End Try
     End Function
 
@@ -1273,7 +1273,7 @@ Public Class dAccountMaster
             ExecuteQuery(strsql)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Updateinterestind7", gModuleName, True)
+            Throw LANVOVEXError(ex, "Updateinterestind7", gModuleName, True)
         End Try
     End Sub
 
@@ -1289,7 +1289,7 @@ Public Class dAccountMaster
             End If
             ExecuteQuery(strsql)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateAllowAccessFromOtherBranch", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateAllowAccessFromOtherBranch", gModuleName, True)
         End Try
     End Sub
 End Class

@@ -16,7 +16,7 @@ Public Class dAccountOpenRequest
             pSelectQuery = dbHelper.GetSelectQuery(TableName) + " where Code = " + CStr(pCode)
             GetRecord = OpenDataTable(pSelectQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -34,7 +34,7 @@ Public Class dAccountOpenRequest
             Next
             InsertUpdateRecord = UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 End Class

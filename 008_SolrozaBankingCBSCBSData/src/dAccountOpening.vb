@@ -14,7 +14,7 @@ Public Class dAccountOpening
             Dim pSelectQuery As String = dbHelper.GetSelectQuery(TableName) + " where Auto= " + CStr(pAutoNo)
             GetRecordByAuto = OpenDataTable(pSelectQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAuto", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByAuto", gModuleName, True)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef dt As DataTable) As Boolean
@@ -33,7 +33,7 @@ Public Class dAccountOpening
             Next
             InsertUpdateRecord = UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     Function GetListForReview(ByVal pForAuthorisation As Short) As DataTable
@@ -57,7 +57,7 @@ Public Class dAccountOpening
                 pCondition
             GetListForReview = OpenDataTable(pQry, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForReview", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForReview", gModuleName, True)
         End Try
     End Function
     Function GetAcTypeAccountOpeningMapping(ByVal pBaseType As Short, ByVal pCurrencyCode As String) As Integer
@@ -72,7 +72,7 @@ Public Class dAccountOpening
             End If
             GetAcTypeAccountOpeningMapping = CInt(pAcType)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcTypeAccountOpeningMapping", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAcTypeAccountOpeningMapping", gModuleName, True)
         End Try
     End Function
     Function CheckOnlineAcOpenInformationExists(ByVal pCustNo As Integer) As Integer
@@ -87,7 +87,7 @@ Public Class dAccountOpening
             End If
             CheckOnlineAcOpenInformationExists = CInt(pAutoNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckOnlineAcOpenInformationExists", gModuleName, True)
+            Throw LANVOVEXError(ex, "CheckOnlineAcOpenInformationExists", gModuleName, True)
         End Try
     End Function
 End Class

@@ -13,7 +13,7 @@ Public Class dAccountOpeningDocument
             Dim pSelectQuery As String = dbHelper.GetSelectQuery(TableName) + " where Auto= " + CStr(pAutoNo)
             GetRecordByAuto = OpenDataTable(pSelectQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAuto", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByAuto", gModuleName, True)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef dt As DataTable) As Boolean
@@ -30,7 +30,7 @@ Public Class dAccountOpeningDocument
             Next
             InsertUpdateRecord = UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -39,7 +39,7 @@ Public Class dAccountOpeningDocument
             Dim pQuery As String = dbHelper.GetSelectQuery(TableName) + " where RefAuto=" + CStr(pRefAuto)
             GetListByRefAuto = OpenDataTable(pQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByRefAuto", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListByRefAuto", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -56,7 +56,7 @@ Public Class dAccountOpeningDocument
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveDocument", gModuleName, True)
+            Throw LANVOVEXError(ex, "RemoveDocument", gModuleName, True)
         End Try
     End Function
 

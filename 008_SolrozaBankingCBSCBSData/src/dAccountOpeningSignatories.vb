@@ -15,7 +15,7 @@ Public Class dAccountOpeningSignatories
             Dim pSelectQuery As String = dbHelper.GetSelectQuery(TableName) + " where Auto= " + CStr(pAutoNo) + " and RefAuto=" & pRefAuto
             GetRecordByAuto = OpenDataTable(pSelectQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAuto", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByAuto", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -25,7 +25,7 @@ Public Class dAccountOpeningSignatories
         Try
             InsertUpdateRecord = UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -39,7 +39,7 @@ Public Class dAccountOpeningSignatories
             ExecuteQuery(pDeleteQuery, True, 180)
             RemoveListByRefAuto = True
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveListByRefAuto", gModuleName, True)
+            Throw LANVOVEXError(ex, "RemoveListByRefAuto", gModuleName, True)
         End Try
     End Function
 
@@ -48,7 +48,7 @@ Public Class dAccountOpeningSignatories
             Dim pQuery As String = dbHelper.GetSelectQuery(TableName) + " where RefAuto=" + CStr(pRefAuto)
             GetListByRefAuto = OpenDataTable(pQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByRefAuto", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListByRefAuto", gModuleName, True)
         End Try
     End Function
 
@@ -63,7 +63,7 @@ Public Class dAccountOpeningSignatories
                 " where S.RefAuto=" & pRefAuto
             GetListForReview = OpenDataTable(pQry, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForReview", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForReview", gModuleName, True)
         End Try
     End Function
 End Class

@@ -16,7 +16,7 @@ Public Class dAccountRecoveryAssign
             Dim pSelectQuery As String = dbHelper.GetSelectQuery(TableName) + " where Auto= " + CStr(pAutoNo)
             GetRecordByAuto = OpenDataTable(pSelectQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAuto", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByAuto", gModuleName, True)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef dt As DataTable) As Boolean
@@ -34,7 +34,7 @@ Public Class dAccountRecoveryAssign
             Next
             InsertUpdateRecord = UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -53,7 +53,7 @@ Public Class dAccountRecoveryAssign
             End If
                 GetRecordByAcNo = OpenDataTable(pQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAcNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByAcNo", gModuleName, True)
         End Try
     End Function
 #End Region

@@ -11,7 +11,7 @@ Imports System.Data.Common
 ''' <summary>
 ''' Data access for AccountType and its constitution and alert tables. SQL is built as text: strings
 ''' go through EscapeSqlText inside quotes, comma lists go through ToNumberList, and other values
-''' arrive as typed numbers or dates. Errors are wrapped by VSTLError with the method name and
+''' arrive as typed numbers or dates. Errors are wrapped by LANVOVEXError with the method name and
 ''' gModuleName and rethrown, except in the methods that return Nothing instead.
 ''' </summary>
 Public Class dAccountType
@@ -62,7 +62,7 @@ Public Class dAccountType
             GetRecordByAlphaCode = Me.OpenDataTable(strQuery, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAlphaCode", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByAlphaCode", gModuleName, True)
         End Try
     End Function
     'GETS A RECORD BY AccountTypeID
@@ -75,7 +75,7 @@ Public Class dAccountType
              " WHERE Code = " & CStr(AccountTypeID) & " AND UPPER(CurrencyCode)='" & EscapeSqlText(CurrencyCode.Trim.ToUpper) & "'"
             GetRecord = Me.OpenDataTable(SQLString, TableName, True)
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -89,7 +89,7 @@ Public Class dAccountType
 
             GetRecordForFlexi = Me.OpenDataTable(SQLString, TableName, True)
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetRecordForFlexi", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetRecordForFlexi", gModuleName, True)
         End Try
     End Function
     'INSERTS/UPDATES A RECORD FROM THE GIVEN DATATABLE
@@ -120,7 +120,7 @@ Public Class dAccountType
 
             InsertUpdateRecord = True
         Catch Excep As Exception
-            Throw VSTLError(Excep, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(Excep, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -140,7 +140,7 @@ Public Class dAccountType
             dt = Me.OpenDataTable(SQLString, TableName, True)
             GetList = dt
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetList", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetList", gModuleName, True)
         End Try
     End Function
 
@@ -153,7 +153,7 @@ Public Class dAccountType
             dt = Me.OpenDataTable(SQLString, TableName, True)
             GetListForFromToAcTypes = dt
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetListForFromToAcTypes", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetListForFromToAcTypes", gModuleName, True)
         End Try
     End Function
     Public Function GetList(ByVal CurrencyCode As String) As DataTable
@@ -166,7 +166,7 @@ Public Class dAccountType
             dt = Me.OpenDataTable(SQLString, TableName, True)
             GetList = dt
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetList", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetList", gModuleName, True)
         End Try
     End Function
 
@@ -179,7 +179,7 @@ Public Class dAccountType
             dt = Me.OpenDataTable(SQLString, TableName, True)
             GetListActypeBase = dt
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetList", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetList", gModuleName, True)
         End Try
     End Function
 
@@ -233,7 +233,7 @@ Public Class dAccountType
             SQLString = SQLString & "" & sqlCurrency & " order by at.code"
             Me.OpenDataTable(SQLString, dt, "GetListByBaseType", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByBaseType", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListByBaseType", gModuleName, True)
         End Try
         Return dt
     End Function
@@ -260,7 +260,7 @@ Public Class dAccountType
                 GetSchemeNature = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByBaseType", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListByBaseType", gModuleName, True)
         Finally
             dt = Nothing
         End Try
@@ -293,7 +293,7 @@ Public Class dAccountType
                 Return Val(dt.Rows(0)("BaseType").ToString)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBaseType", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetBaseType", gModuleName, True)
         End Try
     End Function
 
@@ -311,7 +311,7 @@ Public Class dAccountType
                 ValidForFDReceiptIssue = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "ValidForFDReceiptIssue", gModuleName, True)
+            Throw LANVOVEXError(ex, "ValidForFDReceiptIssue", gModuleName, True)
         Finally
             dt = Nothing
         End Try
@@ -342,7 +342,7 @@ Public Class dAccountType
 
             GetAcBAT = Me.OpenDataTable(SQLString1, TableName, True)
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetAcBAT", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetAcBAT", gModuleName, True)
         End Try
     End Function
 
@@ -361,7 +361,7 @@ Public Class dAccountType
 
             GetRangeOfRecords = Me.OpenDataTable(SQLString, TableName, True)
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetRangeOfRecords", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetRangeOfRecords", gModuleName, True)
         End Try
     End Function
 
@@ -375,7 +375,7 @@ Public Class dAccountType
 
             GetAcTypeListForFwdIntChq = Me.OpenDataTable(SQLString, TableName, True)
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetAcTypeListForFwdIntChq", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetAcTypeListForFwdIntChq", gModuleName, True)
         End Try
     End Function
     Public Function GetIntPayableAcList(Optional ByVal pBaseType As BaseTypeEnum = 0) As DataTable
@@ -392,7 +392,7 @@ Public Class dAccountType
             End If
             GetIntPayableAcList = OpenDataTable(SQLString, TableName, True)
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetIntPayableAcList", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetIntPayableAcList", gModuleName, True)
         End Try
     End Function
     Public Function GetIntRecableAcList(Optional ByVal pBaseType As BaseTypeEnum = 0) As DataTable
@@ -409,7 +409,7 @@ Public Class dAccountType
             dt = OpenDataTable(SQLString, TableName, True)
             Return dt
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetIntRecableAcList", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetIntRecableAcList", gModuleName, True)
         End Try
     End Function
 
@@ -426,7 +426,7 @@ Public Class dAccountType
 
             GetValidListForAcOpening = OpenDataTable(SQLString, TableName, True)
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetValidListForAcOpening", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetValidListForAcOpening", gModuleName, True)
         End Try
     End Function
 
@@ -438,7 +438,7 @@ Public Class dAccountType
             SQLString = dbHelper.GetSelectQuery("accounttype") & " where basetype = 6 and UPPER(schemenature) = 'D' "
             Return OpenDataTable(SQLString, TableName, True)
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetAcTypeForDailyDeposit", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetAcTypeForDailyDeposit", gModuleName, True)
         End Try
     End Function
 
@@ -449,7 +449,7 @@ Public Class dAccountType
           " and UPPER(schemenature) = '" & EscapeSqlText(pScheme.ToUpper) & "' "
             Return OpenDataTable(SQLString, TableName, True)
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetAcTypeForDailyDeposit", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetAcTypeForDailyDeposit", gModuleName, True)
         End Try
     End Function
 
@@ -459,7 +459,7 @@ Public Class dAccountType
             SQLString = dbHelper.GetSelectQuery("accounttype") & " where  code = " & Pcode
             Return OpenDataTable(SQLString, TableName, True)
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetAcTypeForDailyDeposit", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetAcTypeForDailyDeposit", gModuleName, True)
         End Try
     End Function
 
@@ -479,7 +479,7 @@ Public Class dAccountType
             dt = Me.OpenDataTable(SQLString, TableName, True)
             Return dt
         Catch Excep As Exception
-            VSTLError(Excep, "GetListOrderByCode", gModuleName, True)
+            LANVOVEXError(Excep, "GetListOrderByCode", gModuleName, True)
         End Try
     End Function
 
@@ -602,7 +602,7 @@ Public Class dAccountType
             GetBakhtAccount = dt
         Catch Excep As Exception
             dt = Nothing
-            Throw VSTLError(Excep, "GetBakhtAccount", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetBakhtAccount", gModuleName, True)
         End Try
     End Function
 
@@ -622,7 +622,7 @@ Public Class dAccountType
 
             GetListByAccountType = dt
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetListByAccountType", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetListByAccountType", gModuleName, True)
         End Try
     End Function
 
@@ -637,7 +637,7 @@ Public Class dAccountType
             dt = OpenDataTable(SQLString, TableName, True)
             Return dt
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetDistinctAccountTypes", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetDistinctAccountTypes", gModuleName, True)
         End Try
     End Function
 
@@ -652,7 +652,7 @@ Public Class dAccountType
             dt = OpenDataTable(SQLString, TableName, True)
             Return dt
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetDistinctAccountTypes", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetDistinctAccountTypes", gModuleName, True)
         End Try
     End Function
     Public Function GetCurrencyList(ByVal pFromAcType As Short, ByVal pToAcType As Short) As DataTable
@@ -662,7 +662,7 @@ Public Class dAccountType
             SQLString = "select code,currencycode from accounttype where code between " & pFromAcType & " and " & pToAcType & " order by code"
             GetCurrencyList = OpenDataTable(SQLString, "AcTypeCurrency", True)
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetCurrencyList", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetCurrencyList", gModuleName, True)
         End Try
     End Function
     Public Function GetCurrencyListBySchemeNature(ByVal pFromAcType As Short, ByVal pToAcType As Short, ByVal pSchemeNAture As String) As DataTable
@@ -672,7 +672,7 @@ Public Class dAccountType
             SQLString = "select code,currencycode from accounttype where code between " & pFromAcType & " and " & pToAcType & " and  schemenature = '" & EscapeSqlText(pSchemeNAture) & "' order by code"
             GetCurrencyListBySchemeNature = OpenDataTable(SQLString, "AcTypeCurrency", True)
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetCurrencyList", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetCurrencyList", gModuleName, True)
         End Try
     End Function
     Public Function GetCurrencyCodeByAlphaCode(ByVal pstrAcAlphaCode As String) As String
@@ -688,7 +688,7 @@ Public Class dAccountType
                 GetCurrencyCodeByAlphaCode = ""
             End If
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetCurrencyCodeByAlphaCode", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetCurrencyCodeByAlphaCode", gModuleName, True)
         End Try
     End Function
 
@@ -707,7 +707,7 @@ Public Class dAccountType
             dt = Me.OpenDataTable(SQLString, TableName, True)
             GetListByBaseType = dt
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetListByBaseType", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetListByBaseType", gModuleName, True)
         End Try
     End Function
     Public Function GetListByNotBaseType(ByVal intListOpt As myListOptions, ByVal strBaseType As String) As DataTable
@@ -725,7 +725,7 @@ Public Class dAccountType
             dt = Me.OpenDataTable(SQLString, TableName, True)
             GetListByNotBaseType = dt
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetListByBaseType", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetListByBaseType", gModuleName, True)
         End Try
     End Function
 
@@ -735,7 +735,7 @@ Public Class dAccountType
             SQLString = "select Code,Alphacode,AccountName from AccountType where UPPER(CurrencyCode) = '" & EscapeSqlText(PCurrency.ToUpper) & "' and UPPER(SchemeNature) = 'C'"
             GetListCurrAccountType = Me.OpenDataTable(SQLString, TableName, True)
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetListByBaseType", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetListByBaseType", gModuleName, True)
         End Try
     End Function
 
@@ -763,7 +763,7 @@ Public Class dAccountType
             Me.OpenDataTable(SQLString, dt, "GetListByBaseType", True)
             GetAccountTypes = dt
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetAccountTypes", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetAccountTypes", gModuleName, True)
         End Try
     End Function
 
@@ -787,7 +787,7 @@ Public Class dAccountType
             Me.OpenDataTable(SQLString, dt, "GetListAccountType", True)
             GetAllAccountTypes = dt
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetAllAccountTypes", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetAllAccountTypes", gModuleName, True)
         End Try
     End Function
     Public Function GetFlexiAccountTypes(ByVal CurrencyCode As String) As DataTable
@@ -805,7 +805,7 @@ Public Class dAccountType
             Me.OpenDataTable(SQLString, dt, "GetListByBaseType", True)
             GetFlexiAccountTypes = dt
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetFlexiAccountTypes", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetFlexiAccountTypes", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -836,7 +836,7 @@ Public Class dAccountType
             dt = Me.OpenDataTable(SQLString, "", True)
             GetListforSocietyAndMember = dt
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetListforSocietyMember", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetListforSocietyMember", gModuleName, True)
         End Try
     End Function
 
@@ -854,7 +854,7 @@ Public Class dAccountType
             dt = Me.OpenDataTable(SQLString, "", True)
             GetDirectSocietyAndMemberType = dt
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetListforSocietyMember", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetListforSocietyMember", gModuleName, True)
         End Try
     End Function
 
@@ -867,7 +867,7 @@ Public Class dAccountType
 
             Return Me.OpenDataTable(SQLString, "", True)
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetListforSocietyMember", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetListforSocietyMember", gModuleName, True)
         End Try
     End Function
 
@@ -879,7 +879,7 @@ Public Class dAccountType
              " WHERE BaseType = " & pBaseType
             Return OpenDataTable(SQLString, TableName, True)
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetRecordByBaseType", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetRecordByBaseType", gModuleName, True)
         End Try
     End Function
 
@@ -899,7 +899,7 @@ Public Class dAccountType
             dt = Me.OpenDataTable(SQLString, TableName, True)
             GetListByBaseTypeIslamic = dt
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetListByBaseTypeIslamic", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetListByBaseTypeIslamic", gModuleName, True)
         End Try
     End Function
 
@@ -917,7 +917,7 @@ Public Class dAccountType
             dt = Me.OpenDataTable(SQLString, TableName, True)
             Return dt
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetListStEnBaseType", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetListStEnBaseType", gModuleName, True)
         End Try
     End Function
 
@@ -944,7 +944,7 @@ Public Class dAccountType
             dt = OpenDataTable(SQLString, TableName, True)
             Return dt
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetListStEnBaseTypeWithGLAcNoAndName", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetListStEnBaseTypeWithGLAcNoAndName", gModuleName, True)
         End Try
     End Function
 
@@ -969,7 +969,7 @@ Public Class dAccountType
             dt = OpenDataTable(SQLString, TableName, True)
             Return dt
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetBorrowerTypesList", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetBorrowerTypesList", gModuleName, True)
         End Try
     End Function
     Public Function GetLimitGracePeriodFromAcType(ByVal mAcno As Double) As Integer
@@ -985,7 +985,7 @@ Public Class dAccountType
                 GetLimitGracePeriodFromAcType = 0
             End If
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetLimitGracePeriodFromAcType", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetLimitGracePeriodFromAcType", gModuleName, True)
         End Try
     End Function
 
@@ -1012,7 +1012,7 @@ Public Class dAccountType
             dt = OpenDataTable(SQLString, TableName, True)
             Return dt
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetBorrowerTypesList", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetBorrowerTypesList", gModuleName, True)
         End Try
     End Function
 
@@ -1029,7 +1029,7 @@ Public Class dAccountType
                 Return True
             End If
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetBorrowerTypesList", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetBorrowerTypesList", gModuleName, True)
         End Try
     End Function
 
@@ -1050,7 +1050,7 @@ Public Class dAccountType
             End If
 
         Catch Excep As Exception
-            Throw VSTLError(Excep, "CheckAccountTypeisDirectDistrictBank", gModuleName, True)
+            Throw LANVOVEXError(Excep, "CheckAccountTypeisDirectDistrictBank", gModuleName, True)
         End Try
     End Function
     Public Function GetAcTypeForUnClaimedAc(ByVal BaseType As Integer, ByVal AcType As Integer) As DataTable
@@ -1061,7 +1061,7 @@ Public Class dAccountType
             mstrQuery = "SElect Code,AlphaCode from Accounttype where Basetype = " & BaseType & " and code <>  " & AcType & ""
             OpenDataTable(mstrQuery, dt, "GetAcTypeForUnClaimedAc", True)
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetAcTypeForUnClaimedAc", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetAcTypeForUnClaimedAc", gModuleName, True)
         End Try
         Return dt
 
@@ -1089,7 +1089,7 @@ Public Class dAccountType
             End If
             GetIntGracePeriod = CInt(iClosing)
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetIntGracePeriod", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetIntGracePeriod", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -1113,7 +1113,7 @@ Public Class dAccountType
 
             Return OpenDataTable(SQLString, "", True)
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetIntGracePeriod", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetIntGracePeriod", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -1148,7 +1148,7 @@ Public Class dAccountType
             Next
             Return UpdateDataTable(dt)
         Catch Excep As Exception
-            Throw VSTLError(Excep, "SetAcTypeWiseConstitutionData", gModuleName, True)
+            Throw LANVOVEXError(Excep, "SetAcTypeWiseConstitutionData", gModuleName, True)
         End Try
 
 
@@ -1175,7 +1175,7 @@ Public Class dAccountType
                 Return True
             End If
         Catch Excep As Exception
-            Throw VSTLError(Excep, "IsCustomerConstitutionMatch", gModuleName, True)
+            Throw LANVOVEXError(Excep, "IsCustomerConstitutionMatch", gModuleName, True)
         End Try
     End Function
 
@@ -1192,7 +1192,7 @@ Public Class dAccountType
             dt = OpenDataTable(SQLString, TableName, True)
             Return dt
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetGoldRDAccountTypes", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetGoldRDAccountTypes", gModuleName, True)
         End Try
     End Function
 
@@ -1218,7 +1218,7 @@ Public Class dAccountType
             End If
             GetLoanRepayWithBreakup = CInt(iClosing)
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetLoanRepayWithBreakup", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetLoanRepayWithBreakup", gModuleName, True)
         End Try
     End Function
 
@@ -1247,7 +1247,7 @@ Public Class dAccountType
             ' A stored value outside the Short range raises an overflow.
             GetBankingMethod = CShort(iClosing)
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetBankingMethod", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetBankingMethod", gModuleName, True)
         End Try
     End Function
 
@@ -1272,7 +1272,7 @@ Public Class dAccountType
             ' 2.5 gives 2 and 3.5 gives 4.
             GetFlexiRevFdInMultipleOff = CInt(iClosing)
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetFlexiRevFdInMultipleOff", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetFlexiRevFdInMultipleOff", gModuleName, True)
         End Try
     End Function
 
@@ -1292,7 +1292,7 @@ Public Class dAccountType
 
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "isFlexiDepositLive", gModuleName, True)
+            Throw LANVOVEXError(ex, "isFlexiDepositLive", gModuleName, True)
         End Try
 
     End Function
@@ -1311,7 +1311,7 @@ Public Class dAccountType
 
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "IsActypeFlexi", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsActypeFlexi", gModuleName, True)
         End Try
     End Function
     Public Function GetAlphaCode(ByVal pCode As Short, ByVal pCurrencyCode As String) As String
@@ -1321,7 +1321,7 @@ Public Class dAccountType
             ' Appending "" turns a missing row or a NULL alpha code into an empty string.
             Return CStr(resAlphaCode & "")
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetAlphaCode", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetAlphaCode", gModuleName, True)
         End Try
     End Function
 
@@ -1342,7 +1342,7 @@ Public Class dAccountType
                 Return False
             End If
         Catch Excep As Exception
-            Throw VSTLError(Excep, "IsAgentAllowed", gModuleName, True)
+            Throw LANVOVEXError(Excep, "IsAgentAllowed", gModuleName, True)
         End Try
     End Function
 
@@ -1361,7 +1361,7 @@ Public Class dAccountType
                 Return False
             End If
         Catch Excep As Exception
-            Throw VSTLError(Excep, "IsAcOpeningThorughCAMS", gModuleName, True)
+            Throw LANVOVEXError(Excep, "IsAcOpeningThorughCAMS", gModuleName, True)
         End Try
     End Function
 
@@ -1380,7 +1380,7 @@ Public Class dAccountType
                 Return False
             End If
         Catch Excep As Exception
-            Throw VSTLError(Excep, "IsFDRenewalRequestAllowed", gModuleName, True)
+            Throw LANVOVEXError(Excep, "IsFDRenewalRequestAllowed", gModuleName, True)
         End Try
     End Function
 
@@ -1421,7 +1421,7 @@ Public Class dAccountType
             SQLString = SQLString & "" & sqlCurrency & " order by at.code"
             Me.OpenDataTable(SQLString, dt, "GetListByBaseTypeFReqWise", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByBaseTypeFReqWise", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListByBaseTypeFReqWise", gModuleName, True)
         End Try
         Return dt
     End Function
@@ -1433,7 +1433,7 @@ Public Class dAccountType
             SQLStr.Append(dbHelper.GetSelectQuery("AcTypeAlertParameters") & " Where AcType=" & pAcType & " and CurrencyCode='" & EscapeSqlText(pCurrencyCode) & "'")
             GetAcTypeAlertParameters = OpenDataTable(SQLStr.ToString, "AcTypeAlertParameters", True)
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetAcTypeAlertParameters", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetAcTypeAlertParameters", gModuleName, True)
         End Try
     End Function
 
@@ -1443,7 +1443,7 @@ Public Class dAccountType
             ' reports.
             Return UpdateDataTable(dt, True)
         Catch Excep As Exception
-            Throw VSTLError(Excep, "SaveAcTypeAlertParameters", gModuleName, True)
+            Throw LANVOVEXError(Excep, "SaveAcTypeAlertParameters", gModuleName, True)
         End Try
     End Function
 
@@ -1496,7 +1496,7 @@ Public Class dAccountType
             ' choose between commit and rollback.
             Res = True
         Catch Excep As Exception
-            Throw VSTLError(Excep, "ApplytoAllAcTypes", gModuleName, True)
+            Throw LANVOVEXError(Excep, "ApplytoAllAcTypes", gModuleName, True)
         Finally
             ' On failure the Catch has already rethrown, but the rollback below still runs. Any
             ' error from the rollback is discarded, so the caller sees the original exception.
@@ -1552,7 +1552,7 @@ Public Class dAccountType
 
             Res = True
         Catch Excep As Exception
-            Throw VSTLError(Excep, "ApplytoAllCustomerTypes", gModuleName, True)
+            Throw LANVOVEXError(Excep, "ApplytoAllCustomerTypes", gModuleName, True)
         Finally
             If Res AndAlso Not dbTrn Is Nothing Then
                 dbTrn.Commit()
@@ -1580,7 +1580,7 @@ Public Class dAccountType
             SQLStr.Append(dbHelper.GetSelectQuery("AccountAlertParameters") & " Where AcNo=" & pAcNo)
             Return OpenDataTable(SQLStr.ToString, "AccountAlertParameters", True)
         Catch Excep As Exception
-            Throw VSTLError(Excep, "AccountAlertParameters", gModuleName, True)
+            Throw LANVOVEXError(Excep, "AccountAlertParameters", gModuleName, True)
         End Try
     End Function
 
@@ -1590,7 +1590,7 @@ Public Class dAccountType
             SQLStr.Append(dbHelper.GetSelectQuery("CustTypeAlertParameters") & " Where CustomerBaseType=" & pBaseType & " and CustomerType=" & pCustType)
             GetCustTypeAlertParameters = OpenDataTable(SQLStr.ToString, "CustTypeAlertParameters", True)
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetCustTypeAlertParameters", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetCustTypeAlertParameters", gModuleName, True)
         End Try
     End Function
 
@@ -1600,7 +1600,7 @@ Public Class dAccountType
             SQLStr.Append(dbHelper.GetSelectQuery("CustomerAlertParameters") & " Where CustId=" & pCustNo)
             Return OpenDataTable(SQLStr.ToString, "CustomerAlertParameters", True)
         Catch Excep As Exception
-            Throw VSTLError(Excep, "CustomerAlertParameters", gModuleName, True)
+            Throw LANVOVEXError(Excep, "CustomerAlertParameters", gModuleName, True)
         End Try
     End Function
 
@@ -1630,7 +1630,7 @@ Public Class dAccountType
             End If
             GetNewAlertParameter = OpenDataTable(SQLStr.ToString, "alertparametersnew ", True)
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetNewAlertParameter", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetNewAlertParameter", gModuleName, True)
         End Try
     End Function
 
@@ -1650,7 +1650,7 @@ Public Class dAccountType
             End If
             GetMaxLimitForMinorCust = CDec(iClosing)
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetMaxLimitForMinorCust", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetMaxLimitForMinorCust", gModuleName, True)
         End Try
     End Function
 
@@ -1670,7 +1670,7 @@ Public Class dAccountType
             dt = Me.OpenDataTable(SQLString, TableName, True)
             GetListByBaseTypeForPEL = dt
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetListByBaseTypeForPEL", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetListByBaseTypeForPEL", gModuleName, True)
         End Try
     End Function
     Public Function GetLoanRepPattern(ByVal intAcType As Integer, ByVal strCurrencyCode As String) As String
@@ -1686,7 +1686,7 @@ Public Class dAccountType
             If IsNothing(iClosing) OrElse IsDBNull(iClosing) Then Return ""
             GetLoanRepPattern = CStr(iClosing)
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetLoanRepPattern", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetLoanRepPattern", gModuleName, True)
         End Try
     End Function
     Public Function GetCalcIntOnValDate(ByVal intAcType As Integer, ByVal strCurrencyCode As String) As Byte
@@ -1704,7 +1704,7 @@ Public Class dAccountType
             ' an overflow.
             GetCalcIntOnValDate = iClosing
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetCalcIntOnValDate", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetCalcIntOnValDate", gModuleName, True)
         End Try
     End Function
 End Class

@@ -23,7 +23,7 @@ Public Class dAccountTypeBR : Inherits DataCommon
             strSQLQuery = dbHelper.GetSelectQuery(TableName) & " where code = " & AccountTypeID & " and BranchCode = " & BranchID & " and UPPER(CurrencyCode) = '" & CurrencyCode.ToUpper.Replace("'", "''") & "'"
             GetRecord = OpenDataTable(strSQLQuery, dt, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -35,7 +35,7 @@ Public Class dAccountTypeBR : Inherits DataCommon
         Try
             InsertUpdateRecord = Me.UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -62,7 +62,7 @@ Public Class dAccountTypeBR : Inherits DataCommon
             If rsTemp.Rows(0).IsNull(0) Then Return 0
             Return rsTemp.Rows(0).Item(0)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextFDRNoForAlpha", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNextFDRNoForAlpha", gModuleName, True)
         End Try
     End Function
 
@@ -103,7 +103,7 @@ Public Class dAccountTypeBR : Inherits DataCommon
                 & " Order By A.BaseType,A.Code"
             Return OpenDataTable(strsql, dt, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetValidListForAcOpening", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetValidListForAcOpening", gModuleName, True)
         End Try
     End Function
 
@@ -139,7 +139,7 @@ Public Class dAccountTypeBR : Inherits DataCommon
 
             Return OpenDataTable(strSQL, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetValidAcTypeListByBaseType", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetValidAcTypeListByBaseType", gModuleName, True)
         End Try
     End Function
 
@@ -188,7 +188,7 @@ Public Class dAccountTypeBR : Inherits DataCommon
                 & " Order By A.BaseType,A.Code "
                 Return OpenDataTable(strsql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetValidListForAcOpening", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetValidListForAcOpening", gModuleName, True)
         End Try
     End Function
 
@@ -227,7 +227,7 @@ Public Class dAccountTypeBR : Inherits DataCommon
                 & " Order By A.BaseType,A.Code"
             Return OpenDataTable(strsql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetValidListForAcOpening", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetValidListForAcOpening", gModuleName, True)
         End Try
     End Function
 
@@ -265,7 +265,7 @@ Public Class dAccountTypeBR : Inherits DataCommon
             & " Order By A.BaseType,A.Code"
             Return OpenDataTable(strsql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetValidListOfMemAcTypes", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetValidListOfMemAcTypes", gModuleName, True)
         End Try
     End Function
 
@@ -292,7 +292,7 @@ Public Class dAccountTypeBR : Inherits DataCommon
             Return OpenDataTable(strsql, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetValidListForAcOpeningByMobileApp", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetValidListForAcOpeningByMobileApp", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -316,7 +316,7 @@ Public Class dAccountTypeBR : Inherits DataCommon
 
             Return OpenDataTable(strsql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetValidListForAcOpeningByMobileApp", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetValidListForAcOpeningByMobileApp", gModuleName, True)
         End Try
     End Function
 
@@ -330,7 +330,7 @@ Public Class dAccountTypeBR : Inherits DataCommon
             ExecuteQuery(vQuery, True, 180)
             blnReturnValue = True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateLastAccountNumber", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateLastAccountNumber", gModuleName, True)
         End Try
         Return blnReturnValue
     End Function
@@ -348,7 +348,7 @@ Public Class dAccountTypeBR : Inherits DataCommon
                     pBranchId, pCurrencyCode.ToUpper.Replace("'", "''"), pMemAcType)
             Return OpenDataTable(vQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSocietyAccounts", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetSocietyAccounts", gModuleName, True)
         End Try
     End Function
 
@@ -378,7 +378,7 @@ Public Class dAccountTypeBR : Inherits DataCommon
 
             Return returnValue
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAvailableAcNoForMultipleCurrency", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAvailableAcNoForMultipleCurrency", gModuleName, True)
         Finally
             vObject = Nothing
         End Try
@@ -411,7 +411,7 @@ Public Class dAccountTypeBR : Inherits DataCommon
 
             Return returnValue
         Catch ex As Exception
-            Throw VSTLError(ex, "IsAcNoExistForMultipleCurrency", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsAcNoExistForMultipleCurrency", gModuleName, True)
         Finally
             vObject = Nothing
         End Try
@@ -453,7 +453,7 @@ Public Class dAccountTypeBR : Inherits DataCommon
 
             Return OpenDataTable(vSqlStr, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetValidListForMultipleCurrencyAccount", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetValidListForMultipleCurrencyAccount", gModuleName, True)
         End Try
     End Function
 
@@ -480,7 +480,7 @@ Public Class dAccountTypeBR : Inherits DataCommon
 
             Return OpenDataTable(strsql, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetIntProvisionDtl", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetIntProvisionDtl", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -521,7 +521,7 @@ Public Class dAccountTypeBR : Inherits DataCommon
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcTypeBrvalue", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAcTypeBrvalue", gModuleName, True)
         Finally
             ' The table is disposed on every path, including when the lookup throws.
             If dt IsNot Nothing Then dt.Dispose()
@@ -555,7 +555,7 @@ Public Class dAccountTypeBR : Inherits DataCommon
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsPassbookPrintingAllow", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsPassbookPrintingAllow", gModuleName, True)
         End Try
     End Function
 
@@ -573,7 +573,7 @@ Public Class dAccountTypeBR : Inherits DataCommon
             If IsNothing(vObject) OrElse IsDBNull(vObject) Then vObject = 0
             Return CInt(vObject)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetClearNetBal", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetClearNetBal", gModuleName, True)
         End Try
     End Function
 
@@ -587,7 +587,7 @@ Public Class dAccountTypeBR : Inherits DataCommon
             If IsNothing(vObject) OrElse IsDBNull(vObject) Then vObject = 0
             Return CInt(vObject)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetchkFolioEntry", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetchkFolioEntry", gModuleName, True)
         End Try
     End Function
 
@@ -602,7 +602,7 @@ Public Class dAccountTypeBR : Inherits DataCommon
             If CShort(vObject) = 1 Then Return True
             Return False
         Catch ex As Exception
-            Throw VSTLError(ex, "isAccounttypeLive", gModuleName, True)
+            Throw LANVOVEXError(ex, "isAccounttypeLive", gModuleName, True)
         End Try
     End Function
 
@@ -651,7 +651,7 @@ Public Class dAccountTypeBR : Inherits DataCommon
                 & " Order By A.BaseType,A.Code "
             Return OpenDataTable(strsql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetValidListForAcOpening", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetValidListForAcOpening", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -672,7 +672,7 @@ Public Class dAccountTypeBR : Inherits DataCommon
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsSilentIntApplicable", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsSilentIntApplicable", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -693,7 +693,7 @@ Public Class dAccountTypeBR : Inherits DataCommon
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsLateIntApplicable", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsLateIntApplicable", gModuleName, True)
         End Try
     End Function
 End Class

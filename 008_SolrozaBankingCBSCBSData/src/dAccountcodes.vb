@@ -23,7 +23,7 @@ Public Class dAccountcodes : Inherits DataCommon
             End If
             Return OpenDataTable(sSelect, dt, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -31,7 +31,7 @@ Public Class dAccountcodes : Inherits DataCommon
         Try
             Return UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -48,7 +48,7 @@ Public Class dAccountcodes : Inherits DataCommon
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateAccBorrowerCode", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateAccBorrowerCode", gModuleName, True)
         End Try
     End Function
     Public Function GetBorrowerCode(ByVal acno As Double) As String
@@ -56,7 +56,7 @@ Public Class dAccountcodes : Inherits DataCommon
             ' A null BorrowerCode is returned as an empty string.
             Return ExecuteScalar("select " & GetIsNullForSQL() & "(BorrowerCode,'') from AccountCodes where acno=" & acno, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBorrowerCode", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetBorrowerCode", gModuleName, True)
         End Try
     End Function
     'Select one record from table which are used for calculate risk categorization
@@ -68,7 +68,7 @@ Public Class dAccountcodes : Inherits DataCommon
             Dim sSql As String = "select " & GetIsNullForSQL() & "(a.industry,0) as industry," & GetIsNullForSQL() & "(a.PrioritySector,0) as PrioritySector from accountcodes a where (" & GetIsNullForSQL() & "(a.industry,0) > 0  or " & GetIsNullForSQL() & "(a.PrioritySector,0) > 0) and a.acno= " & dblAcNo
             Return OpenDataTable(sSql, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDataForAccountRiskCategorization", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetDataForAccountRiskCategorization", gModuleName, True)
         End Try
     End Function
 
@@ -83,7 +83,7 @@ Public Class dAccountcodes : Inherits DataCommon
                 Return dt.Rows(0)("RiskScore")
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAccountRiskTypeAndScore", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAccountRiskTypeAndScore", gModuleName, True)
         End Try
     End Function
 End Class

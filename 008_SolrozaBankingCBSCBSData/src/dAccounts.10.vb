@@ -31,7 +31,7 @@ Partial Public Class dAccounts
             lAccountRejectReasonsTable.Rows.Add(lAccountRejectReasonsRow)
             Return UpdateDataTable(lAccountRejectReasonsTable)
         Catch ex As Exception
-            Throw VSTLError(ex, "AddRejectReason", gModuleName, True)
+            Throw LANVOVEXError(ex, "AddRejectReason", gModuleName, True)
         End Try
     End Function
 
@@ -43,7 +43,7 @@ Partial Public Class dAccounts
                 GetAcOpeningDate = CDate(obj)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCustomerNumber", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCustomerNumber", gModuleName, True)
         Finally
             obj = Nothing
         End Try
@@ -59,7 +59,7 @@ Partial Public Class dAccounts
             End If
             Return OpenDataTable(lQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListOfAc", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListOfAc", gModuleName, True)
         End Try
     End Function
     Public Function GetListOfAc(ByVal acTypes As String, Optional ByVal pCloseInd As Short = 0) As DataTable
@@ -72,7 +72,7 @@ Partial Public Class dAccounts
             End If
             Return OpenDataTable(lQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListOfAc", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListOfAc", gModuleName, True)
         End Try
     End Function
     Public Function GetListOfAc(ByVal custNo As Double, Optional ByVal pCloseInd As Short = 0) As DataTable
@@ -85,7 +85,7 @@ Partial Public Class dAccounts
             End If
             Return OpenDataTable(lQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListOfAc", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListOfAc", gModuleName, True)
         End Try
     End Function
     Public Function IsCustomerhavaodac(ByVal dblCustno As Double) As Boolean
@@ -100,7 +100,7 @@ Partial Public Class dAccounts
             End If
             Return False
         Catch ex As Exception
-            Throw VSTLError(ex, "IsCustomerhavaodac", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsCustomerhavaodac", gModuleName, True)
         Finally
             obj = Nothing
         End Try
@@ -187,7 +187,7 @@ Partial Public Class dAccounts
             ExecuteQuery(lquery, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateAcForCorrectionBeforeAutho", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateAcForCorrectionBeforeAutho", gModuleName, True)
         End Try
     End Function
 

@@ -16,7 +16,7 @@ Partial Public Class dAccounts
             ' value to IsCustomerhaveLoanAdvAc.
             Return OpenDataTable("select AcNo,ProcessOver,Status from Accounts where Customernumber=" & custNo & " and authorised <> 0 ", "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedAccounts", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedAccounts", gModuleName, True)
         End Try
     End Function
     Public Function GetAcDetailsForFDInt(ByVal dblAcno As Double, ByRef bytBasetype As Byte, _
@@ -110,7 +110,7 @@ Partial Public Class dAccounts
             GetAcDetailsForFDInt = True
 
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetAcDetailsForFDInt", gModuleName, True)
+            Throw LANVOVEXError(Ex, "GetAcDetailsForFDInt", gModuleName, True)
         Finally
             ' The table is cleared and disposed even when a lookup throws.
             If Not IsNothing(rsTemp) Then
@@ -150,7 +150,7 @@ Partial Public Class dAccounts
             strSQL += "   order by a.acno"
             GetRangeOfRecordsForInterbranchTrn = OpenDataTable(strSQL.ToString, TableName, True)
         Catch ex As System.Exception
-            Throw VSTLError(ex, "GetRangeOfRecordsForInterbranchTrn", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRangeOfRecordsForInterbranchTrn", gModuleName, True)
         Finally
 
         End Try
@@ -175,7 +175,7 @@ Partial Public Class dAccounts
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsHoInterBranchAccount", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsHoInterBranchAccount", gModuleName, True)
         End Try
     End Function
     Public Function GetInterBrHOGLAcNo(ByVal pAcNo As Long, ByVal pBranchCode As Integer) As Long
@@ -200,7 +200,7 @@ Partial Public Class dAccounts
             obj = ExecuteScalar(strSQL, True)
             If Not obj Is Nothing Then GetInterBrHOGLAcNo = CLng(obj) Else GetInterBrHOGLAcNo = 0
         Catch ex As Exception
-            Throw VSTLError(ex, "GetInterBrHOGLAcNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetInterBrHOGLAcNo", gModuleName, True)
         End Try
     End Function
 
@@ -223,7 +223,7 @@ Partial Public Class dAccounts
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsAccountExists", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsAccountExists", gModuleName, True)
         End Try
     End Function
     'Function          : IsCustomerhaveLoanAdvAc
@@ -253,7 +253,7 @@ Partial Public Class dAccounts
             End If
 
         Catch Ex As Exception
-            Throw VSTLError(Ex, "IsCustomerhavaodac", gModuleName, True)
+            Throw LANVOVEXError(Ex, "IsCustomerhavaodac", gModuleName, True)
         Finally
             objTemp = Nothing
         End Try
@@ -270,7 +270,7 @@ Partial Public Class dAccounts
             ExecuteQuery("update Depositmaster set status=9 where acno=" & pAcno, True, 180)
             UpdateDailydeposit = True
         Catch Ex As Exception
-            Throw VSTLError(Ex, "UpdateDailydeposit", gModuleName, True)
+            Throw LANVOVEXError(Ex, "UpdateDailydeposit", gModuleName, True)
         End Try
     End Function
 
@@ -300,7 +300,7 @@ Partial Public Class dAccounts
                 Return True
             End If
         Catch Ex As Exception
-            Throw VSTLError(Ex, "IsAccountAccessAloweForUser", gModuleName, True)
+            Throw LANVOVEXError(Ex, "IsAccountAccessAloweForUser", gModuleName, True)
         Finally
             objTemp = Nothing
         End Try
@@ -377,7 +377,7 @@ Partial Public Class dAccounts
             ExecuteQuery(strSQL, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateAccountStatusAddRemarks", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateAccountStatusAddRemarks", gModuleName, True)
         Finally
             If rsAcno IsNot Nothing Then
                 rsAcno.Rows.Clear()
@@ -462,7 +462,7 @@ Partial Public Class dAccounts
             End If
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateCustomerRiskCategory", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateCustomerRiskCategory", gModuleName, True)
         End Try
     End Function
 
@@ -510,7 +510,7 @@ Partial Public Class dAccounts
 
             UpdateCustomerRiskCategory = True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateCustomerRiskCategory", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateCustomerRiskCategory", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -525,7 +525,7 @@ Partial Public Class dAccounts
                      "order by A.Acno"
             GetAcnoListForCRR = OpenDataTable(strSQL, "", True)
         Catch ex As System.Exception
-            Throw VSTLError(ex, "GetAcnoListForCRR", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAcnoListForCRR", gModuleName, True)
         End Try
 
     End Function

@@ -22,7 +22,7 @@ Partial Public Class dAccounts
             Next
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertAcnoListForCRR", gModuleName)
+            Throw LANVOVEXError(ex, "InsertAcnoListForCRR", gModuleName)
         End Try
     End Function
 #End Region
@@ -62,7 +62,7 @@ Partial Public Class dAccounts
             sbQuery.Append(" order by a.acno ")
             Return OpenDataTable(sbQuery.ToString(), TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRangeOfRecordsForLockerCharges", gModuleName)
+            Throw LANVOVEXError(ex, "GetRangeOfRecordsForLockerCharges", gModuleName)
         Finally
             If Not sbQuery Is Nothing Then
                 sbQuery.Length = 0 : sbQuery = Nothing
@@ -95,7 +95,7 @@ Partial Public Class dAccounts
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsAccountStaff", gModuleName)
+            Throw LANVOVEXError(ex, "IsAccountStaff", gModuleName)
         Finally
             objRet = Nothing
             sbQuery = Nothing
@@ -117,7 +117,7 @@ Partial Public Class dAccounts
                 Return ""
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcNameOnly", gModuleName)
+            Throw LANVOVEXError(ex, "GetAcNameOnly", gModuleName)
         Finally
 
         End Try
@@ -284,7 +284,7 @@ Partial Public Class dAccounts
 
             Return OpenDataTable(sbQuery.ToString(), TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRangeOfRecordsForAcMst", gModuleName)
+            Throw LANVOVEXError(ex, "GetRangeOfRecordsForAcMst", gModuleName)
         Finally
             If Not sbQuery Is Nothing Then
                 sbQuery.Length = 0 : sbQuery = Nothing

@@ -15,7 +15,7 @@ Partial Public Class dAccounts
                 " and branchcode = " & pBrCode & " and status <> 9 "
             Return OpenDataTable(strQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRangeOfRecords", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRangeOfRecords", gModuleName, True)
         End Try
     End Function
 
@@ -128,7 +128,7 @@ Partial Public Class dAccounts
 
             Return oRs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRangeOfRecordsForAcMst", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRangeOfRecordsForAcMst", gModuleName, True)
         Finally
             ' Clearing in Finally runs on both the return path and the error path.
             If sbQuery IsNot Nothing Then
@@ -194,7 +194,7 @@ Partial Public Class dAccounts
             sbQuery.Append(" order by a.acno ")
             Return OpenDataTable(sbQuery.ToString, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRangeOfRecordsForMobileBankCharges", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRangeOfRecordsForMobileBankCharges", gModuleName, True)
         Finally
             If sbQuery IsNot Nothing Then
                 sbQuery.Length = 0
@@ -235,7 +235,7 @@ Partial Public Class dAccounts
             Return OpenDataTable(sbQuery.ToString, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByAcType", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListByAcType", gModuleName, True)
         Finally
             If sbQuery IsNot Nothing Then
                 sbQuery.Length = 0
@@ -351,7 +351,7 @@ Partial Public Class dAccounts
 
             Return OpenDataTable(sbQuery.ToString, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByAcTypeFordeposit", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListByAcTypeFordeposit", gModuleName, True)
         Finally
             If sbQuery IsNot Nothing Then
                 sbQuery.Length = 0

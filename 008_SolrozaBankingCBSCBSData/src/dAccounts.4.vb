@@ -175,9 +175,9 @@ Partial Public Class dAccounts
                 End If
             End If
         Catch ex As Exception
-            ' Every catch rethrows whatever VSTLError builds from the exception, the method name
+            ' Every catch rethrows whatever LANVOVEXError builds from the exception, the method name
             ' and gModuleName.
-            Throw VSTLError(ex, "GetCurrentInterestRates", Me.gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCurrentInterestRates", Me.gModuleName, True)
         Finally
             If dt IsNot Nothing Then
                 dt.Rows.Clear()
@@ -245,7 +245,7 @@ Partial Public Class dAccounts
                 sOutHOAcName = dt.Rows(0).Item(1).ToString
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetHOAccount", Me.gModuleName, True)
+            Throw LANVOVEXError(ex, "GetHOAccount", Me.gModuleName, True)
         Finally
             If dt IsNot Nothing Then
                 dt.Rows.Clear()
@@ -264,7 +264,7 @@ Partial Public Class dAccounts
         Dim nBankNature As Int16 = 0
         Dim sSQL As String
         ' getBankNature runs outside the Try, so a failure there reaches the caller without
-        ' VSTLError wrapping. The bank nature decides how company and signatory names print.
+        ' LANVOVEXError wrapping. The bank nature decides how company and signatory names print.
         nBankNature = getBankNature()
 
         Try
@@ -326,7 +326,7 @@ Partial Public Class dAccounts
             End If
             Return OpenDataTable(sSQL, Me.TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDataForChqBkPrint", Me.gModuleName, True)
+            Throw LANVOVEXError(ex, "GetDataForChqBkPrint", Me.gModuleName, True)
         End Try
     End Function
 #End Region
@@ -365,7 +365,7 @@ Partial Public Class dAccounts
             SQLString.Append(" order by a.acno")
             Return OpenDataTable(SQLString.ToString, Me.TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCustomerAddressListForPartyStmt", Me.gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCustomerAddressListForPartyStmt", Me.gModuleName, True)
         Finally
             If SQLString IsNot Nothing Then
                 SQLString.Length = 0
@@ -390,7 +390,7 @@ Partial Public Class dAccounts
             SQL.Append(" order by acno")
             Return OpenDataTable(SQL.ToString, Me.TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcListForGBLRateChange", Me.gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAcListForGBLRateChange", Me.gModuleName, True)
         Finally
             If SQL IsNot Nothing Then
                 SQL.Length = 0
@@ -425,7 +425,7 @@ Partial Public Class dAccounts
             End If
             Return OpenDataTable(SQL, "accountmaster", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcListForCrPatternGBLChange", Me.gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAcListForCrPatternGBLChange", Me.gModuleName, True)
         End Try
     End Function
 #End Region
@@ -469,7 +469,7 @@ Partial Public Class dAccounts
             Return OpenDataTable(SQL, "accountmaster", True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcListForCrPatternGBLChange", Me.gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAcListForCrPatternGBLChange", Me.gModuleName, True)
         End Try
 
     End Function
@@ -490,7 +490,7 @@ Partial Public Class dAccounts
             If vInput Is Nothing OrElse IsDBNull(vInput) Then vInput = ""
             Return vInput
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcCurrency", Me.gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAcCurrency", Me.gModuleName, True)
         Finally
             vInput = Nothing
         End Try

@@ -38,8 +38,8 @@ Partial Public Class dAccounts
             End If
 
         Catch ex As Exception
-            ' Errors are rethrown through VSTLError with the method and module name.
-            Throw VSTLError(ex, "GetAcAlpha_Name_Currency", gModuleName, True)
+            ' Errors are rethrown through LANVOVEXError with the method and module name.
+            Throw LANVOVEXError(ex, "GetAcAlpha_Name_Currency", gModuleName, True)
         Finally
             ' The outputs were already copied out as strings, so clearing the table here does not
             ' affect them.
@@ -76,7 +76,7 @@ Partial Public Class dAccounts
 
             rsTemp = OpenDataTable(sSQL & sWhereSQL & " order by a.currencycode,a.acno", TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBankAccountsList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetBankAccountsList", gModuleName, True)
         End Try
         Return rsTemp
     End Function
@@ -120,7 +120,7 @@ Partial Public Class dAccounts
 
             rsTemp = OpenDataTable(sbSQL.ToString, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcListForStmtByBaseType", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAcListForStmtByBaseType", gModuleName, True)
         Finally
             If sbSQL IsNot Nothing Then
                 sbSQL.Length = 0
@@ -199,7 +199,7 @@ Partial Public Class dAccounts
 
             Return OpenDataTable(sbSQL.ToString, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRsOfAcListForStmt", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRsOfAcListForStmt", gModuleName, True)
         Finally
             If sbSQL IsNot Nothing Then
                 sbSQL.Length = 0
@@ -223,7 +223,7 @@ Partial Public Class dAccounts
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcListToActivateEBankingByCustID", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAcListToActivateEBankingByCustID", gModuleName, True)
         End Try
         Return rsTemp
     End Function
@@ -237,7 +237,7 @@ Partial Public Class dAccounts
             sSQL = dbHelper.GetSelectQuery("operationMode") & " where (Joint is null or Joint = 0)  and code = " & pMode
             rsTemp = OpenDataTable(sSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOperationMode", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetOperationMode", gModuleName, True)
         End Try
         Return rsTemp
     End Function
@@ -251,7 +251,7 @@ Partial Public Class dAccounts
             sSQL = dbHelper.GetSelectQuery("operationMode") & " where Minor = 1  and code = " & pMode
             rsTemp = OpenDataTable(sSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOperationModeMinor", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetOperationModeMinor", gModuleName, True)
         End Try
         Return rsTemp
     End Function
@@ -274,7 +274,7 @@ Partial Public Class dAccounts
             sSql = "Update Accounts Set NetbankingAllow=" & pNetBankAllow & ",netbankingtransallow=" & pNetBankTransAllow & " where acno in (" & sAcnoList & ")"
             ExecuteQuery(sSql, True, 180)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateNetBankingStatus", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateNetBankingStatus", gModuleName, True)
         End Try
     End Function
 
@@ -309,7 +309,7 @@ Partial Public Class dAccounts
             Return rsTemp
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcStmtListView", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAcStmtListView", gModuleName, True)
         End Try
     End Function
 

@@ -218,7 +218,7 @@ Partial Public Class dAccounts
             End If
             Return lClsprint.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcStmtListViewByCurrencyCode", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAcStmtListViewByCurrencyCode", gModuleName, True)
         Finally
             If lSql IsNot Nothing Then
                 lSql.Length = 0

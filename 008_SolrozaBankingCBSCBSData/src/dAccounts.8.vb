@@ -314,7 +314,7 @@ Partial Public Class dAccounts
         Catch ex As Exception
             ' Any failure, including one from a half-built working table, is wrapped with this
             ' method and module name and rethrown. Finally still runs the cleanup.
-            Throw VSTLError(ex, "GetAcStmtListViewByCurrencyCodeSummary", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAcStmtListViewByCurrencyCodeSummary", gModuleName, True)
         Finally
             If strBuilder IsNot Nothing Then
                 strBuilder.Length = 0

@@ -38,7 +38,7 @@ Partial Public Class dAccounts
                 GetAcnoDetailsByAcnoCardNo = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcnoDetailsByAcnoCardNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAcnoDetailsByAcnoCardNo", gModuleName, True)
         Finally
             ' The outputs were filled from the row before this runs, so clearing the table does
             ' not change them.
@@ -68,7 +68,7 @@ Partial Public Class dAccounts
             If lngAcno Is Nothing OrElse IsDBNull(lngAcno) Then lngAcno = 0
             GetCashOnHandAccount = lngAcno
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCashOnHandAccount", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCashOnHandAccount", gModuleName, True)
         Finally
             lngAcno = Nothing
         End Try
@@ -94,7 +94,7 @@ Partial Public Class dAccounts
             GetCashOnHandDetails = OpenDataTable(strSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCashOnHandDetails", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCashOnHandDetails", gModuleName, True)
         End Try
     End Function
     Public Function GetAcListByCustIDForModify(ByVal pCustNo As Long) As DataTable
@@ -128,7 +128,7 @@ Partial Public Class dAccounts
             GetAcListByCustIDForModify = OpenDataTable(strQuery.ToString, "", True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcListByCustIDForModify", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAcListByCustIDForModify", gModuleName, True)
         Finally
             If strQuery IsNot Nothing Then
                 strQuery.Length = 0
@@ -148,7 +148,7 @@ Partial Public Class dAccounts
             ExecuteQuery(strSQL, True, 180)
             UpdateLimitStatusWhenNewAcReject = True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateLimitStatusWhenNewAcReject", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateLimitStatusWhenNewAcReject", gModuleName, True)
         End Try
     End Function
     Public Function GetSpecificAcListByCustID(ByVal pCustNo As Long, ByVal pBaseType As Int32, _
@@ -178,7 +178,7 @@ Partial Public Class dAccounts
 
             GetSpecificAcListByCustID = OpenDataTable(strSQL, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSpecificAcListByCustID", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetSpecificAcListByCustID", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -210,7 +210,7 @@ Partial Public Class dAccounts
             strSQL.Append(" order by a.acno")
             GetPointerAcList = OpenDataTable(strSQL.ToString, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPointerAcList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetPointerAcList", gModuleName, True)
         Finally
             If strSQL IsNot Nothing Then
                 strSQL.Length = 0
@@ -251,7 +251,7 @@ Partial Public Class dAccounts
             strSQL.Append(" order by a.acno")
             GetPointerAcListWithBranchCode = OpenDataTable(strSQL.ToString, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPointerAcListWithBranchCode", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetPointerAcListWithBranchCode", gModuleName, True)
         Finally
             If strSQL IsNot Nothing Then
                 strSQL.Length = 0
@@ -277,7 +277,7 @@ Partial Public Class dAccounts
             strSQL.Append(" order by a.acno")
             GetSuspenseAcPaybleList = OpenDataTable(strSQL.ToString, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSuspenseAcPaybleList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetSuspenseAcPaybleList", gModuleName, True)
         Finally
             If strSQL IsNot Nothing Then
                 strSQL.Length = 0
@@ -299,7 +299,7 @@ Partial Public Class dAccounts
             ExecuteQuery(S, True, 180)
             UpdatePreviousRemark = True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdatePreviousRemark", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdatePreviousRemark", gModuleName, True)
         End Try
     End Function
     Public Function GetIBITAcList(ByVal pIBITNature As EnumClass.GLPLAccountNatureEnum, ByVal pBranchCode As Int64, ByVal pCurrencyCode As String) As DataTable
@@ -315,7 +315,7 @@ Partial Public Class dAccounts
             strSQL.Append(" order by a.acno")
             GetIBITAcList = (OpenDataTable(strSQL.ToString, "IBITAcList", True))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetIBITAcList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetIBITAcList", gModuleName, True)
         Finally
             If strSQL IsNot Nothing Then
                 strSQL.Length = 0
@@ -339,7 +339,7 @@ Partial Public Class dAccounts
                     "and a.supervisor = u2.code"
             GetTDQuery = OpenDataTable(sql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTDQuery", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetTDQuery", gModuleName, True)
         End Try
     End Function
     Public Function GetLastAccountNo(ByVal BranchCode As Integer, ByVal AcType As Integer) As Long
@@ -352,7 +352,7 @@ Partial Public Class dAccounts
 
             GetLastAccountNo = ExecuteScalar(strSQL, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLastAccountNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetLastAccountNo", gModuleName, True)
         End Try
     End Function
     Public Function GetAcnoInFD(ByVal pAcno As Double) As DataTable
@@ -360,7 +360,7 @@ Partial Public Class dAccounts
             Dim sqlstring = dbHelper.GetSelectQuery(TableName) & " where Acno = " & pAcno & " and BaseType = 6 and Status <> 9 "
             GetAcnoInFD = OpenDataTable(sqlstring, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcnoInFD", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAcnoInFD", gModuleName, True)
         End Try
     End Function
 
@@ -382,7 +382,7 @@ Partial Public Class dAccounts
             ExecuteQuery(strSQL, True, 180)
             UpdateStatementDate = True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateStatementDate", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateStatementDate", gModuleName, True)
         End Try
     End Function
     Public Function GetCustomerNumber(ByVal Acno As Double) As Integer
@@ -396,7 +396,7 @@ Partial Public Class dAccounts
             If Not IsDBNull(objValue) Then lngCode = objValue
             GetCustomerNumber = lngCode
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCustomerNumber", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCustomerNumber", gModuleName, True)
         Finally
             objValue = Nothing
         End Try
@@ -447,7 +447,7 @@ Partial Public Class dAccounts
             End If
             GetLastAcNoForCustNoAndAcType = lngNewAcNo
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLastAcNoForCustNoAndAcType", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetLastAcNoForCustNoAndAcType", gModuleName, True)
         End Try
     End Function
     Public Function AddToAcOpenFromMobileApp(ByVal pAcNo As Long) As Boolean
@@ -455,7 +455,7 @@ Partial Public Class dAccounts
             ' New rows are stored with status 0.
             ExecuteQuery("insert into AccountOpenFromMobile (AcNo,Status) values(" & pAcNo & ",0)", True, 180)
         Catch ex As Exception
-            Throw VSTLError(ex, "AddToAcOpenFromMobileApp", gModuleName, True)
+            Throw LANVOVEXError(ex, "AddToAcOpenFromMobileApp", gModuleName, True)
         End Try
     End Function
     Public Function IsOpenedFromMobileApplication(ByVal pAcNo As Long) As Boolean
@@ -470,7 +470,7 @@ Partial Public Class dAccounts
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsOpenedFromMobileApplication", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsOpenedFromMobileApplication", gModuleName, True)
         Finally
             objTemp = Nothing
         End Try

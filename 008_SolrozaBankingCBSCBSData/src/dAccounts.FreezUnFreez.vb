@@ -17,7 +17,7 @@ Public Class dAccountFreez : Inherits DataCommon
             sQuery = dbHelper.GetSelectQuery(TableName) & " where Auto= " & pAutoNo
             Return OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAuto", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByAuto", gModuleName, True)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef dt As DataTable) As Boolean
@@ -36,7 +36,7 @@ Public Class dAccountFreez : Inherits DataCommon
 
             Return UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -53,7 +53,7 @@ Public Class dAccountFreez : Inherits DataCommon
             'status<>9 for locker
             Return OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAcNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByAcNo", gModuleName, True)
         End Try
     End Function
 
@@ -71,7 +71,7 @@ Public Class dAccountFreez : Inherits DataCommon
             Return OpenDataTable(sQuery, "", True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthorisation", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForAuthorisation", gModuleName, True)
         End Try
     End Function
 
@@ -156,7 +156,7 @@ Public Class dAccountFreez : Inherits DataCommon
             End If
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateAccountFeezDetails", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateAccountFeezDetails", gModuleName, True)
         End Try
     End Function
 
@@ -168,7 +168,7 @@ Public Class dAccountFreez : Inherits DataCommon
             sQuery = "select a.Auto, b.descr Freezingind, a.freezdate, a.freezingamount, a.freezreason,u.AlphaCode as FreezBy,t.BranchCode FreezBranch from accountfreez a left outer join Terminals t on t.Code=a.freezentrynode , users u,  (select c1.code," & GetIsNullForSQL() & "(c2.descr,c1.descr) as descr from freezingind c1 left outer join freezingind c2 on c1.code=c2.code and UPPER(c2.LangId)='" & (Threading.Thread.CurrentThread.CurrentUICulture.TextInfo.CultureName & "").Trim().ToUpper() & "' where UPPER(c1.LangId)='EN-US') b where a.acno = " & mAcno & " and a.freezingind = b.code and a.freezoperator =u.code  and a.status = 0 order by a.auto "
             Return OpenDataTable(sQuery, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByAcnoForFreezUnMark", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListByAcnoForFreezUnMark", gModuleName, True)
         End Try
     End Function
 
@@ -181,7 +181,7 @@ Public Class dAccountFreez : Inherits DataCommon
             sQuery = dbHelper.GetSelectQuery("AccountStatusChangeHistory") & " where AutoNo=-1"
             Return OpenDataTable(sQuery, "AccountStatusChangeHistory", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcStatusChangeHistoryRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAcStatusChangeHistoryRecord", gModuleName, True)
         End Try
     End Function
     Public Function AddInAcStatusChangeHistory(ByRef dt As DataTable) As Boolean
@@ -198,7 +198,7 @@ Public Class dAccountFreez : Inherits DataCommon
 
             Return UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "AddInAcStatusChangeHistory", gModuleName, True)
+            Throw LANVOVEXError(ex, "AddInAcStatusChangeHistory", gModuleName, True)
         End Try
     End Function
 

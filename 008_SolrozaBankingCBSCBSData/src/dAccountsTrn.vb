@@ -37,7 +37,7 @@ Partial Public Class dAccountsTrn
                         & "on a.actype=at.code  and  a.currencycode=at.currencycode  and a.acno = " & dblAccountNumber
             Return OpenDataTable(sqlstring, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidAccountForTrn", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsValidAccountForTrn", gModuleName, True)
         Finally
         End Try
 
@@ -64,7 +64,7 @@ Partial Public Class dAccountsTrn
                         & GetIsNullForSQL() & "(authorised,0) as AUTHORISED  from customer c where code=" & intCustomerNumber
             dtTable = OpenDataTable(SqlString, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "IsvalidCustomerForTrn", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsvalidCustomerForTrn", gModuleName, True)
         End Try
         Return dtTable
     End Function
@@ -74,7 +74,7 @@ Partial Public Class dAccountsTrn
             Dim sqlstring As String = "select "
 
         Catch ex As Exception
-            Throw VSTLError(ex, "getAcMasterDetails", gModuleName, True)
+            Throw LANVOVEXError(ex, "getAcMasterDetails", gModuleName, True)
         End Try
     End Function
 
@@ -95,7 +95,7 @@ Partial Public Class dAccountsTrn
                         & " from ACCOUNTS a LEFT OUTER JOIN Customer c ON c.Code=a.customernumber ,ACCOUNTTYPE at ,BranchMaster b WHERE a.actype=at.code and a.currencycode=at.currencycode   and a.acno = " & dblAcNo & " and a.BranchCode=b.Code "
             dtTable = OpenDataTable(sqlstring, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAccountRecordForPartyStmt", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAccountRecordForPartyStmt", gModuleName, True)
         End Try
         Return dtTable
     End Function
@@ -717,7 +717,7 @@ LoadBalances:
             ToDate = DtUpTo
             Return dtTable
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForPartyStatement", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForPartyStatement", gModuleName, True)
         Finally
             ' The scratch table is dropped here so that it is also removed when an error is
             ' thrown.

@@ -9,7 +9,7 @@ Public Class dActionSubcode
 
     Private Const TableName As String = "ActionSubcode"
     ''' <summary>
-    ''' Passed to VSTLError with each method name; keep both matching the class and method names
+    ''' Passed to LANVOVEXError with each method name; keep both matching the class and method names
     ''' when renaming.
     ''' </summary>
     Private Const gModuleName As String = "Solroza.Banking.CBS.CBSData.dActionSubcode"
@@ -36,7 +36,7 @@ Public Class dActionSubcode
             dt = OpenDataTable(sQuery, TableName, True)
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -53,7 +53,7 @@ Public Class dActionSubcode
             ' The whole table is handed on and its result returned unchanged.
             Return UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -75,7 +75,7 @@ Public Class dActionSubcode
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
 
         End Try
     End Function
@@ -101,7 +101,7 @@ Public Class dActionSubcode
             Return CInt(Val(dt.Rows(0).Item(0)))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "AutoNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "AutoNo", gModuleName, True)
         End Try
     End Function
 
@@ -124,7 +124,7 @@ Public Class dActionSubcode
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByActionCode", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListByActionCode", gModuleName, True)
 
         End Try
     End Function

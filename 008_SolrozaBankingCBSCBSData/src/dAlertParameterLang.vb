@@ -20,7 +20,7 @@ Public Class dAlertParameterLang
             End If
             Return OpenDataTable(str, dt, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -28,7 +28,7 @@ Public Class dAlertParameterLang
         Try
             Return UpdateDataTable(dt)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -46,7 +46,7 @@ Public Class dAlertParameterLang
             SQLstr = SQLstr + " Order by Code "
             Return OpenDataTable(SQLstr, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
 
         End Try

@@ -57,7 +57,7 @@ Public Class dAlerts
             End If
             Return OpenDataTable(SqlStr, dt, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
 
     End Function
@@ -93,7 +93,7 @@ Public Class dAlerts
             Next
             Return UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
 
     End Function
@@ -124,7 +124,7 @@ Public Class dAlerts
             Next
             Return UpdateDataTable(dt, True, pConnObj, pTransObj)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecordBYSS", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecordBYSS", gModuleName, True)
         End Try
     End Function
 
@@ -151,7 +151,7 @@ Public Class dAlerts
             Return iAuto
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextAutoNobySS", "DataCommon", True)
+            Throw LANVOVEXError(ex, "GetNextAutoNobySS", "DataCommon", True)
 
         Finally
             obj = Nothing
@@ -218,7 +218,7 @@ Public Class dAlerts
                 Return Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPendingAlerts", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetPendingAlerts", gModuleName, True)
         Finally
             ' This clears only the local reference; the table already returned stays with the
             ' caller.
@@ -252,7 +252,7 @@ Public Class dAlerts
                 Return UpdateDataTable(dt, True)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateSendStatus", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateSendStatus", gModuleName, True)
         Finally
             dt = Nothing
         End Try
@@ -392,7 +392,7 @@ Public Class dAlerts
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "SendPromoSchemeMessage", gModuleName, True)
+            Throw LANVOVEXError(ex, "SendPromoSchemeMessage", gModuleName, True)
         Finally
             ' Both tables are released after the save, on success and on failure alike.
             If (Not DtCust Is Nothing) Then
@@ -426,7 +426,7 @@ Public Class dAlerts
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsAlertAlreadySent", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsAlertAlreadySent", gModuleName, True)
         End Try
     End Function
 
@@ -443,7 +443,7 @@ Public Class dAlerts
             End If
             ExecuteQuery(sSqlstr, True, 180)
         Catch ex As Exception
-            Throw VSTLError(ex, "updateEmailSentDate", gModuleName, True)
+            Throw LANVOVEXError(ex, "updateEmailSentDate", gModuleName, True)
         End Try
     End Sub
 

@@ -19,7 +19,7 @@ Public Class dAmortiseAcNoPattern
             End If
             Return OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef dt As DataTable) As Boolean
@@ -36,7 +36,7 @@ Public Class dAmortiseAcNoPattern
             Next
             UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
 
     End Function
@@ -50,7 +50,7 @@ Public Class dAmortiseAcNoPattern
             End If
             Return OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAcNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByAcNo", gModuleName, True)
         End Try
     End Function
 End Class

@@ -18,7 +18,7 @@ Public Class dAmortiseIntChg
             End If
             Return OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef dt As DataTable) As Boolean
@@ -34,7 +34,7 @@ Public Class dAmortiseIntChg
             Next
             UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
 
     End Function
@@ -47,7 +47,7 @@ Public Class dAmortiseIntChg
                     " and (IsAmortised is null or IsAmortised= 0)"
             Return OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToAmortiseForDate", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListToAmortiseForDate", gModuleName, True)
         End Try
     End Function
 End Class

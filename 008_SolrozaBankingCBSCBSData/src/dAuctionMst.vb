@@ -20,7 +20,7 @@ Public Class dAuctionMst
             SQL = GetSelectQuery(TableName) & " where AuctionNumber=" & mAuto & " and BranchCode=" & mBranchCode
             GetRecord = OpenDataTable(SQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -28,7 +28,7 @@ Public Class dAuctionMst
         Try
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -49,7 +49,7 @@ Public Class dAuctionMst
                 GetAutoNo = CInt(mRS.Rows(0).Item(0))
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAutoNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAutoNo", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -63,7 +63,7 @@ Public Class dAuctionMst
                     "and Authorised=1 and BranchCode=" & mBranchCode
             GetList = OpenDataTable(SQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 
@@ -76,7 +76,7 @@ Public Class dAuctionMst
         Try
             GetListForBidEntry = GetListForBidEntry(mBranchCode, New Date)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForBidEntry", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForBidEntry", gModuleName, True)
         End Try
     End Function
 
@@ -121,7 +121,7 @@ Public Class dAuctionMst
             'Execute Query
             GetListForBidEntry = OpenDataTable(SQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForBidEntry", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForBidEntry", gModuleName, True)
         End Try
     End Function
 
@@ -138,7 +138,7 @@ Public Class dAuctionMst
         Dim intUserDeptCode As Integer
         Try
             ' Precondition: the branch must exist. Rows(0) is read without a count check, so a
-            ' missing branch raises an error through VSTLError.
+            ' missing branch raises an error through LANVOVEXError.
             With pObjBranchMaster
                 Dtable = .GetRecord(mBranchCode, Nothing)
             End With
@@ -211,7 +211,7 @@ Public Class dAuctionMst
             'Execute Query
             GetUnAuthorisedList = OpenDataTable(SQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedList", gModuleName, True)
         End Try
     End Function
 
@@ -268,7 +268,7 @@ Public Class dAuctionMst
             'Execute Query
             GetUnAuthorisedListOfBidderSelection = OpenDataTable(SQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedListOfBidderSelection", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedListOfBidderSelection", gModuleName, True)
         End Try
     End Function
 
@@ -318,7 +318,7 @@ Public Class dAuctionMst
             GetCutoff = OpenDataTable(SQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedListOfBidderSelection", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedListOfBidderSelection", gModuleName, True)
         End Try
     End Function
 
@@ -339,7 +339,7 @@ Public Class dAuctionMst
 
             RejectSelectedBids = True
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -399,7 +399,7 @@ Public Class dAuctionMst
             TrnSelectedBidDTable.Dispose()
             TrnSelectedBidDTable = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertIntoTrnSelectedBids", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertIntoTrnSelectedBids", gModuleName, True)
         End Try
     End Function
 
@@ -456,7 +456,7 @@ Public Class dAuctionMst
             'Execute Query
             GetListForEdit = OpenDataTable(SQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForEdit", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForEdit", gModuleName, True)
         End Try
     End Function
 

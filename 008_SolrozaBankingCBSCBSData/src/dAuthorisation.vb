@@ -59,7 +59,7 @@ Public Class dAuthorisation : Inherits DataCommon
             End With
             BankNature = CType(getBankNature(), EnumClass.BankNatureEnum)
             ' GetRecord must return a row for BranchID. Row 0 of an empty table raises an
-            ' IndexOutOfRangeException, which surfaces through VSTLError.
+            ' IndexOutOfRangeException, which surfaces through LANVOVEXError.
             dtBranch = dBranchMaster.GetRecord(BranchID)
             ' All date conditions below use the branch working date, not the machine clock.
             Dim WorkingDate As Date = CDate(dtBranch.Rows(0)("WorkingDate"))
@@ -1716,9 +1716,9 @@ Public Class dAuthorisation : Inherits DataCommon
 
 
         Catch exp As Exception
-            ' Any failure is rethrown through VSTLError tagged with the method name. The Finally
+            ' Any failure is rethrown through LANVOVEXError tagged with the method name. The Finally
             ' block still clears the sign-server flag.
-            Throw VSTLError(exp, "GetList", gModuleName, True)
+            Throw LANVOVEXError(exp, "GetList", gModuleName, True)
         Finally
             blnUseSignServer = False
         End Try
@@ -1755,7 +1755,7 @@ Public Class dAuthorisation : Inherits DataCommon
             End If
 
         Catch exp As Exception
-            Throw VSTLError(exp, "GetList", gModuleName, True)
+            Throw LANVOVEXError(exp, "GetList", gModuleName, True)
         Finally
             dtQuery = Nothing
         End Try
@@ -1811,7 +1811,7 @@ Public Class dAuthorisation : Inherits DataCommon
             dtQuery = OpenDataTable(strQuery, "", True)
             Return dtQuery
         Catch exp As Exception
-            Throw VSTLError(exp, "GetListForDebitClearingGlobalAutho", gModuleName, True)
+            Throw LANVOVEXError(exp, "GetListForDebitClearingGlobalAutho", gModuleName, True)
         End Try
 
 
@@ -1829,7 +1829,7 @@ Public Class dAuthorisation : Inherits DataCommon
             sb.Append(" ORDER BY a.BatchAuto ")
             Return OpenDataTable(sb.ToString, "", True)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetUnAuthoListForMultipleSlipClg", gModuleName, True)
+            Throw LANVOVEXError(exp, "GetUnAuthoListForMultipleSlipClg", gModuleName, True)
         Finally
             sb = Nothing
         End Try
@@ -1886,7 +1886,7 @@ Public Class dAuthorisation : Inherits DataCommon
             Return OpenDataTable(strSelectQuery, "", True)
 
         Catch exp As Exception
-            Throw VSTLError(exp, "getListForTrnApproved", gModuleName, True)
+            Throw LANVOVEXError(exp, "getListForTrnApproved", gModuleName, True)
         Finally
             dataB = New dBankParameters
         End Try
@@ -1912,7 +1912,7 @@ Public Class dAuthorisation : Inherits DataCommon
 
             Return OpenDataTable(strQuery, "", True)
         Catch exp As Exception
-            Throw VSTLError(exp, "getlistForGLEntryApproved", gModuleName, True)
+            Throw LANVOVEXError(exp, "getlistForGLEntryApproved", gModuleName, True)
         End Try
     End Function
 
@@ -1933,7 +1933,7 @@ Public Class dAuthorisation : Inherits DataCommon
 
             Return OpenDataTable(strQuery, "", True)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetJPSTOPELAcs", gModuleName, True)
+            Throw LANVOVEXError(exp, "GetJPSTOPELAcs", gModuleName, True)
         End Try
 
     End Function
@@ -1952,7 +1952,7 @@ Public Class dAuthorisation : Inherits DataCommon
             Return OpenDataTable(strQuery, "", True)
 
         Catch exp As Exception
-            Throw VSTLError(exp, "getlistforlimitApproval", gModuleName, True)
+            Throw LANVOVEXError(exp, "getlistforlimitApproval", gModuleName, True)
         End Try
 
 
@@ -1998,7 +1998,7 @@ Public Class dAuthorisation : Inherits DataCommon
             Return OpenDataTable(strQuery, "", True)
 
         Catch exp As Exception
-            Throw VSTLError(exp, "GetListForStaffsalaryApproval", gModuleName, True)
+            Throw LANVOVEXError(exp, "GetListForStaffsalaryApproval", gModuleName, True)
         End Try
     End Function
     ' 'ooooooooooooooooooooooooooooooooooooooooooooooooooooooooooooooooooooooooooooooooooooooooooooooooooooooooooooooooooooooooooo
@@ -2019,7 +2019,7 @@ Public Class dAuthorisation : Inherits DataCommon
             Return OpenDataTable(strQuery, "", True)
 
         Catch exp As Exception
-            Throw VSTLError(exp, "GetListForerminalsAutho", gModuleName, True)
+            Throw LANVOVEXError(exp, "GetListForerminalsAutho", gModuleName, True)
         End Try
     End Function
 

@@ -35,7 +35,7 @@ Public Class dBCTTParameters
 
             Return OpenDataTable(l_sSQL, dt, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -55,7 +55,7 @@ Public Class dBCTTParameters
             Next
             Return UpdateDataTable(dt)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -169,7 +169,7 @@ Public Class dBCTTParameters
             Return retvalue
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBCCTCharges", gModuleName)
+            Throw LANVOVEXError(ex, "GetBCCTCharges", gModuleName)
         Finally
             oAccountDetails = Nothing
             oDefault = Nothing
@@ -193,7 +193,7 @@ Public Class dBCTTParameters
 
             Return OpenDataTable(sQuery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 
@@ -203,7 +203,7 @@ Public Class dBCTTParameters
             ExecuteQuery("Delete from BCTTParameters where Auto = " & pAuto)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteRecord", gModuleName)
+            Throw LANVOVEXError(ex, "DeleteRecord", gModuleName)
         End Try
     End Function
 
@@ -226,7 +226,7 @@ Public Class dBCTTParameters
 
             Return OpenDataTable(sQuery)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBCTTTrans", gModuleName)
+            Throw LANVOVEXError(ex, "GetBCTTTrans", gModuleName)
         End Try
     End Function
 

@@ -26,7 +26,7 @@ Public Class dBCTTTransactions
             Return OpenDataTable(sSQL, dt, TableName)
         Catch ex As Exception
             GetRecord = Nothing
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -35,7 +35,7 @@ Public Class dBCTTTransactions
             ' No Auto numbers are assigned here. Rows are saved with the keys they already carry.
             Return UpdateDataTable(dt)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -59,7 +59,7 @@ Public Class dBCTTTransactions
 
             Return OpenDataTable(sSQL, dt, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 

@@ -24,7 +24,7 @@ Public Class dBalanceSheetGroupMst
             sQuery = dbHelper.GetSelectQuery(TableName) & " where Code = " & pCode
             Return OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -51,7 +51,7 @@ Public Class dBalanceSheetGroupMst
 
             Return UpdateDataTable(dt)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
 
     End Function
@@ -75,7 +75,7 @@ Public Class dBalanceSheetGroupMst
             strSQL = strSQL & " order by IndexID"
             Return OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 
@@ -93,7 +93,7 @@ Public Class dBalanceSheetGroupMst
             End If
         Catch ex As Exception
             GetNextCode = 0
-            Throw VSTLError(ex, "GetNextCode", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNextCode", gModuleName, True)
         Finally
             dt = Nothing
         End Try
@@ -113,7 +113,7 @@ Public Class dBalanceSheetGroupMst
             End If
         Catch ex As Exception
             GetNextIndex = 0
-            Throw VSTLError(ex, "GetNextIndex", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNextIndex", gModuleName, True)
         Finally
             dt = Nothing
         End Try
@@ -127,7 +127,7 @@ Public Class dBalanceSheetGroupMst
             Return True
         Catch ex As Exception
             DeleteGroup = False
-            Throw VSTLError(ex, "DeleteGroup", gModuleName, True)
+            Throw LANVOVEXError(ex, "DeleteGroup", gModuleName, True)
         End Try
     End Function
 
@@ -139,7 +139,7 @@ Public Class dBalanceSheetGroupMst
             ExecuteQuery(sSql, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveAllIndex", gModuleName, True)
+            Throw LANVOVEXError(ex, "RemoveAllIndex", gModuleName, True)
         End Try
     End Function
 #End Region

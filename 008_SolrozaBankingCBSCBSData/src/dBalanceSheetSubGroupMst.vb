@@ -24,7 +24,7 @@ Public Class dBalanceSheetSubGroupMst
             sQuery = dbHelper.GetSelectQuery(TableName) & " where GroupID = " & pGroupId & " and SubGroupCode = " & pSubGroupCode
             Return OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -42,7 +42,7 @@ Public Class dBalanceSheetSubGroupMst
 
             Return OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAuto", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByAuto", gModuleName, True)
         End Try
     End Function
 
@@ -70,7 +70,7 @@ Public Class dBalanceSheetSubGroupMst
 
             Return UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
 
     End Function
@@ -94,7 +94,7 @@ Public Class dBalanceSheetSubGroupMst
 
             Return OpenDataTable(sSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 
@@ -112,7 +112,7 @@ Public Class dBalanceSheetSubGroupMst
             End If
         Catch ex As Exception
             GetNextCode = 0
-            Throw VSTLError(ex, "GetNextCode", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNextCode", gModuleName, True)
         Finally
             dt = Nothing
         End Try
@@ -132,7 +132,7 @@ Public Class dBalanceSheetSubGroupMst
             End If
         Catch ex As Exception
             GetNextIndex = 0
-            Throw VSTLError(ex, "GetNextIndex", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNextIndex", gModuleName, True)
         Finally
             dt = Nothing
         End Try
@@ -145,7 +145,7 @@ Public Class dBalanceSheetSubGroupMst
             ExecuteQuery(sSql, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveAllIndex", gModuleName, True)
+            Throw LANVOVEXError(ex, "RemoveAllIndex", gModuleName, True)
         End Try
     End Function
 #End Region

@@ -1,7 +1,7 @@
 Imports Solroza.Banking.CBS.Enums
 ''' <summary>
 ''' Data access for the Balances history table and the related balance snapshots. Every public
-''' method rethrows errors through VSTLError, tagged with its own name and gModuleName.
+''' method rethrows errors through LANVOVEXError, tagged with its own name and gModuleName.
 ''' </summary>
 Public Class dBalances
     Inherits DataCommon
@@ -50,7 +50,7 @@ Public Class dBalances
             ' The Object from ExecuteScalar is converted to Decimal on return.
             Return mObj
         Catch ex As Exception
-            Throw VSTLError(ex, "GetClosingBalForTheGivenDate", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetClosingBalForTheGivenDate", gModuleName, True)
         End Try
     End Function
 
@@ -62,7 +62,7 @@ Public Class dBalances
             mSqlQuery = "select a.acno,name,b.trndate,b.closingbalance from accounts a,balances b where b.acno=" & pAcno & " and b.branchcode=" & pBranchCode & " and a.acno=b.acno and trndate between '" & pFromDate.ToString(SQLDATEFORMAT(False)) & "' and '" & pToDate.ToString(SQLDATEFORMAT(False)) & "' order by trndate"
             GetClosingBalanceForDates = OpenDataTable(mSqlQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetClosingBalanceForDates", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetClosingBalanceForDates", gModuleName, True)
         End Try
     End Function
 
@@ -83,7 +83,7 @@ Public Class dBalances
             GetRecord = OpenDataTable(sQuery, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef dt As DataTable) As Boolean
@@ -96,7 +96,7 @@ Public Class dBalances
                 InsertUpdateRecord = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     Public Function GetOpeningBalForSpecificDates(ByVal dblAcNo As Double, ByVal vSTrnDate As Date, ByVal vETrnDate As Date, Optional ByVal iBranchCode As Object = Nothing) As DataTable
@@ -138,12 +138,12 @@ Public Class dBalances
             Return OpenDataTable(ssql, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOpeningBalForSpecificDates", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetOpeningBalForSpecificDates", gModuleName, True)
         End Try
     End Function
     ''' <summary>
     ''' Day-end copy of balances into the history tables. Each step is a separate ExecuteQuery
-    ''' call, and an exception stops the remaining steps and is rethrown through VSTLError.
+    ''' call, and an exception stops the remaining steps and is rethrown through LANVOVEXError.
     ''' Returns True only after every step has run.
     ''' </summary>
     Public Function BalTransferFromAccounts(ByRef pTrnDate As Date) As Boolean
@@ -325,7 +325,7 @@ Public Class dBalances
 
             BalTransferFromAccounts = True
         Catch ex As Exception
-            Throw VSTLError(ex, "BalTransferFromAccounts", gModuleName, True)
+            Throw LANVOVEXError(ex, "BalTransferFromAccounts", gModuleName, True)
         End Try
     End Function
     Public Function GetOpBalOnDate(ByVal pAcno As Double, ByVal pAsOn As Date, Optional ByVal pBrCode As Integer = 0) As Decimal
@@ -359,7 +359,7 @@ Public Class dBalances
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOpBalOnDate", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetOpBalOnDate", gModuleName, True)
         End Try
 
     End Function
@@ -374,7 +374,7 @@ Public Class dBalances
             mSQLQuery = dbHelper.GetSelectQuery("balances") & " where acno = " & pAcno & mBrCode & " and (trndate between '" & pStartDate.ToString(SQLDATEFORMAT(False)) & "'  and '" & pEndDate.ToString(SQLDATEFORMAT(False)) & "') "
             GetRecordsForAcNoPeriod = OpenDataTable(mSQLQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordsForAcNoPeriod", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordsForAcNoPeriod", gModuleName, True)
         End Try
     End Function
     Public Function GetMinBalForAcNoPeriod(ByVal pAcno As Double, ByVal pStartDate As Date, ByVal pEndDate As Date, Optional ByVal mIsForOpeningBalance As Boolean = False) As Decimal
@@ -397,7 +397,7 @@ Public Class dBalances
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMinBalForAcNoPeriod", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetMinBalForAcNoPeriod", gModuleName, True)
         End Try
     End Function
 
@@ -446,7 +446,7 @@ Public Class dBalances
             GetRsForLottery = OpenDataTable(mSqlStr, "", True)
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRsForLottery", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRsForLottery", gModuleName, True)
         End Try
 
     End Function
@@ -472,7 +472,7 @@ Public Class dBalances
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOpBalAsDate", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetOpBalAsDate", gModuleName, True)
         Finally
             ' The table is cleared and disposed even when the query throws.
             If Not mDTable Is Nothing Then
@@ -501,7 +501,7 @@ Public Class dBalances
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRDInterestAsOnDate", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRDInterestAsOnDate", gModuleName, True)
         End Try
     End Function
 
@@ -520,7 +520,7 @@ Public Class dBalances
                 Return mObj
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetQuarterEndInterestInd7Bal", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetQuarterEndInterestInd7Bal", gModuleName, True)
         Finally : mObj = Nothing : End Try
     End Function
 
@@ -539,7 +539,7 @@ Public Class dBalances
             mObj = ExecuteScalar(mSqlStr, True)
             Return mObj
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTrnForBalforBMA", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetTrnForBalforBMA", gModuleName, True)
         End Try
     End Function
 
@@ -575,7 +575,7 @@ Public Class dBalances
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOpBalOnDateForMinBal", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetOpBalOnDateForMinBal", gModuleName, True)
         End Try
 
     End Function
@@ -592,7 +592,7 @@ Public Class dBalances
             mobj = ExecuteScalar(sSql, True)
             GetOverDueDate = mobj
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOverDueDate", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetOverDueDate", gModuleName, True)
         End Try
     End Function
 

@@ -34,7 +34,7 @@ Public Class dBankCreditLine
             End If
             Return OpenDataTable(sQuery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -57,7 +57,7 @@ Public Class dBankCreditLine
             'Try Updating 
             Return UpdateDataTable(dt)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -81,7 +81,7 @@ Public Class dBankCreditLine
             Return OpenDataTable(sQuery, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedList", gModuleName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedList", gModuleName)
         Finally
 
         End Try
@@ -121,7 +121,7 @@ Public Class dBankCreditLine
             End If
             Return OpenDataTable(strQuery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetQueryForReport", gModuleName)
+            Throw LANVOVEXError(ex, "GetQueryForReport", gModuleName)
         Finally
             strQuery = Nothing
         End Try
@@ -143,7 +143,7 @@ Public Class dBankCreditLine
             Return CDbl(ExecuteScalar(strQuery))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTotalUsedAmount", gModuleName)
+            Throw LANVOVEXError(ex, "GetTotalUsedAmount", gModuleName)
         Finally
 
         End Try
@@ -228,7 +228,7 @@ Public Class dBankCreditLine
 
             Return OpenDataTable(strQuery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "RsBankCreditLineForReport", gModuleName)
+            Throw LANVOVEXError(ex, "RsBankCreditLineForReport", gModuleName)
         Finally
 
         End Try
@@ -260,7 +260,7 @@ Public Class dBankCreditLine
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPurposeList", gModuleName)
+            Throw LANVOVEXError(ex, "GetPurposeList", gModuleName)
         Finally
             currCulture = Nothing
         End Try
@@ -288,7 +288,7 @@ Public Class dBankCreditLine
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSchemeList", gModuleName)
+            Throw LANVOVEXError(ex, "GetSchemeList", gModuleName)
         Finally
             currCulture = Nothing
         End Try
@@ -316,7 +316,7 @@ Public Class dBankCreditLine
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetIndustryList", gModuleName)
+            Throw LANVOVEXError(ex, "GetIndustryList", gModuleName)
         Finally
             currCulture = Nothing
         End Try
@@ -330,7 +330,7 @@ Public Class dBankCreditLine
             Dim strQuery As String = "Select Auto From BankCreditLine Where Authorised=0 "
             Return OpenDataTable(strQuery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCrLineNosForModify", gModuleName)
+            Throw LANVOVEXError(ex, "GetCrLineNosForModify", gModuleName)
         End Try
     End Function
 
@@ -356,7 +356,7 @@ Public Class dBankCreditLine
 
             Return OpenDataTable(strQuery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBankCrLineByCurrencyCode", gModuleName)
+            Throw LANVOVEXError(ex, "GetBankCrLineByCurrencyCode", gModuleName)
         End Try
     End Function
     Public Function GetBankCreditLine(ByVal pCustCrNo As Integer) As DataTable
@@ -368,7 +368,7 @@ Public Class dBankCreditLine
             strQuery = "Select distinct b.custno from CustomerCreditline b  ,Bankcreditline a where b.bankCrLineNo=a.Auto  and b.Authorised=0 and a.Auto = " & pCustCrNo
             Return OpenDataTable(strQuery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBankCreditLine", gModuleName)
+            Throw LANVOVEXError(ex, "GetBankCreditLine", gModuleName)
         Finally
             strQuery = Nothing
         End Try
@@ -381,7 +381,7 @@ Public Class dBankCreditLine
             strQuery = dbHelper.GetSelectQuery(TableName) & " where Status <> 9 "
             Return OpenDataTable(strQuery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 
@@ -393,7 +393,7 @@ Public Class dBankCreditLine
             strQuery = dbHelper.GetSelectQuery(TableName) & " where Status <> 9 and " & GetIsNullForSQL() & "(NonFundAmount,0) = 0 "
             Return OpenDataTable(strQuery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListIslamic", gModuleName)
+            Throw LANVOVEXError(ex, "GetListIslamic", gModuleName)
         End Try
     End Function
 

@@ -1,4 +1,4 @@
-Imports Solroza.Banking.CBS.CBSFunctions.basGen
+Imports Solroza.Banking.CBS.CBSData.basGen
 Imports System.Text
 Imports Solroza.Banking.CBS.Enums
 Imports System.Configuration
@@ -17,7 +17,7 @@ Public Class dBankMaster : Inherits DataCommon
             GetRecord = OpenDataTable(sQuery, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -35,7 +35,7 @@ Public Class dBankMaster : Inherits DataCommon
             InsertUpdateRecord = UpdateDataTable(dt)
         Catch ex As Exception
 
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -64,7 +64,7 @@ Public Class dBankMaster : Inherits DataCommon
             GetList = OpenDataTable(sSQL, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 
@@ -79,7 +79,7 @@ Public Class dBankMaster : Inherits DataCommon
             GetListForBills = OpenDataTable(strSQL, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForBills", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForBills", gModuleName)
         End Try
     End Function
 
@@ -96,7 +96,7 @@ Public Class dBankMaster : Inherits DataCommon
 
             GetTellerCashRecAck = OpenDataTable(strQuery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTellerCashRecAck", gModuleName)
+            Throw LANVOVEXError(ex, "GetTellerCashRecAck", gModuleName)
         End Try
     End Function
 
@@ -113,7 +113,7 @@ Public Class dBankMaster : Inherits DataCommon
 
             GetTellertoTellerCashRecAck = OpenDataTable(strQuery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTellertoTellerCashRecAck", gModuleName)
+            Throw LANVOVEXError(ex, "GetTellertoTellerCashRecAck", gModuleName)
         End Try
     End Function
 
@@ -177,7 +177,7 @@ Public Class dBankMaster : Inherits DataCommon
             End If
             ExecuteQuery(strSQL.ToString, , 180)
         Catch ex As Exception
-            Throw VSTLError(ex, "AddIntoBALANCEPHOTOSIGNACCESS", gModuleName)
+            Throw LANVOVEXError(ex, "AddIntoBALANCEPHOTOSIGNACCESS", gModuleName)
         End Try
     End Function
 #End Region

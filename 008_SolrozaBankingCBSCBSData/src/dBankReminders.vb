@@ -18,7 +18,7 @@ Public Class dBankReminders
             End If
             Return OpenDataTable(pQuery, "BankReminders", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName, True)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName, True)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
@@ -30,7 +30,7 @@ Public Class dBankReminders
             End If
             Return UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName, True)
         End Try
     End Function
 
@@ -55,7 +55,7 @@ Public Class dBankReminders
             sQuery = sQuery & " order by auto"
             Return OpenDataTable(sQuery, "ListToDisp", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToDisplay", g_modName, True)
+            Throw LANVOVEXError(ex, "GetListToDisplay", g_modName, True)
         End Try
     End Function
 
@@ -66,7 +66,7 @@ Public Class dBankReminders
             Dim pQuery As String = "select distinct batchid as code,Message as Descr from BankReminders where status <> 9 and Batchid is not null"
             Return OpenDataTable(pQuery, "BankReminders", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForRemove", g_modName, True)
+            Throw LANVOVEXError(ex, "GetListForRemove", g_modName, True)
         End Try
     End Function
 
@@ -93,7 +93,7 @@ Public Class dBankReminders
             ExecuteQuery(sqlCommand, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveReminders", g_modName, True)
+            Throw LANVOVEXError(ex, "RemoveReminders", g_modName, True)
         End Try
     End Function
 
@@ -127,7 +127,7 @@ Public Class dBankReminders
             NewAuto = Val(pAuto & "")
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "CreateBankInformation", g_modName, True)
+            Throw LANVOVEXError(ex, "CreateBankInformation", g_modName, True)
         End Try
     End Function
 
@@ -140,7 +140,7 @@ Public Class dBankReminders
             "and b.status<>9 "
             Return OpenDataTable(pQuery, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToRemoveBankInformation", g_modName, True)
+            Throw LANVOVEXError(ex, "GetListToRemoveBankInformation", g_modName, True)
         End Try
     End Function
 
@@ -166,7 +166,7 @@ Public Class dBankReminders
             ExecuteQuery(sqlCommand, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveRemoveBankInformation", g_modName, True)
+            Throw LANVOVEXError(ex, "RemoveRemoveBankInformation", g_modName, True)
         End Try
     End Function
     Public Function GetListOfBankInformation(ByVal pWorkingDate As DateTime) As DataTable
@@ -176,7 +176,7 @@ Public Class dBankReminders
             "and '" & GetDateStringForSQL(pWorkingDate, False) & "' between b.StartDate and b.EndDate order by AutoNo"
             Return OpenDataTable(sqlCmd, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListOfBankInformation", g_modName, True)
+            Throw LANVOVEXError(ex, "GetListOfBankInformation", g_modName, True)
         End Try
     End Function
 #End Region
@@ -203,7 +203,7 @@ Public Class dBankReminders
             End With
             Return IsEmployeeAlert
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckEmployeeAlertActive", g_modName, True)
+            Throw LANVOVEXError(ex, "CheckEmployeeAlertActive", g_modName, True)
         Finally
             If dt IsNot Nothing Then
                 dt.Rows.Clear()
@@ -279,7 +279,7 @@ Public Class dBankReminders
             Next
             ExecuteQuery(sqlCmd.ToString, True, 180)
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", g_modName, True)
+            Throw LANVOVEXError(ex, "RecordChanges", g_modName, True)
         End Try
     End Sub
 End Class

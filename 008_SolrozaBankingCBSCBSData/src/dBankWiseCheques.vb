@@ -20,7 +20,7 @@ Public Class dBankWiseCheques
             " where auto=" & lgAuto
             Return OpenDataTable(sQuery, TableName)
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(Ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -39,7 +39,7 @@ Public Class dBankWiseCheques
             Next
             Return UpdateDataTable(dt)
         Catch Ex As Exception
-            Throw VSTLError(Ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(Ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -52,7 +52,7 @@ Public Class dBankWiseCheques
                                  GetIsNullForSQL() & "(status,0)=0"
             ExecuteQuery(sSql)
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteRecords", gModuleName)
+            Throw LANVOVEXError(ex, "DeleteRecords", gModuleName)
         End Try
     End Function
 
@@ -70,7 +70,7 @@ Public Class dBankWiseCheques
 
             Return OpenDataTable(sQuery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByCity_Dt_Tp", gModuleName)
+            Throw LANVOVEXError(ex, "GetListByCity_Dt_Tp", gModuleName)
         End Try
     End Function
 
@@ -86,7 +86,7 @@ Public Class dBankWiseCheques
                                  " And ClgDate='" & GetDateStringForSQL(pClgDate) & "' And ClgType=" & pClgType
             ExecuteQuery(sSql)
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkAsDespToBrn", gModuleName)
+            Throw LANVOVEXError(ex, "MarkAsDespToBrn", gModuleName)
         End Try
     End Function
 

@@ -1,6 +1,6 @@
 Imports Solroza.Banking.CBS.BaseClasses
 ''' <summary>
-''' Data access for BidderMaster. Each method rethrows any failure wrapped by VSTLError with its own
+''' Data access for BidderMaster. Each method rethrows any failure wrapped by LANVOVEXError with its own
 ''' name and this module name.
 ''' </summary>
 Public Class dBidderMst : Inherits DataCommon
@@ -13,7 +13,7 @@ Public Class dBidderMst : Inherits DataCommon
             Dim sSQL As String = dbHelper.GetSelectQuery(TableName) & " where Auto=" & mAuto
             rs = OpenDataTable(sSQL, TableName, True)
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetRecord", gModuleName, True))
+            Throw (LANVOVEXError(ex, "GetRecord", gModuleName, True))
         End Try
         Return rs
     End Function
@@ -22,7 +22,7 @@ Public Class dBidderMst : Inherits DataCommon
         Try
             Return UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw (VSTLError(ex, "InsertUpdateRecord", gModuleName, True))
+            Throw (LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True))
         End Try
     End Function
 
@@ -40,7 +40,7 @@ Public Class dBidderMst : Inherits DataCommon
                 Return rs.Rows(0).Item(0)
             End If
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetAutoNo", gModuleName, True))
+            Throw (LANVOVEXError(ex, "GetAutoNo", gModuleName, True))
         End Try
     End Function
 
@@ -53,7 +53,7 @@ Public Class dBidderMst : Inherits DataCommon
             rs = OpenDataTable(sSQL, TableName, True)
             Return rs
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetList", gModuleName, True))
+            Throw (LANVOVEXError(ex, "GetList", gModuleName, True))
         End Try
     End Function
 
@@ -66,7 +66,7 @@ Public Class dBidderMst : Inherits DataCommon
         Try
             mStatus = CheckLicNumber(mLicNum, 0)
         Catch ex As Exception
-            Throw (VSTLError(ex, "CheckLicNumber", gModuleName, True))
+            Throw (LANVOVEXError(ex, "CheckLicNumber", gModuleName, True))
         End Try
         Return mStatus
     End Function
@@ -87,7 +87,7 @@ Public Class dBidderMst : Inherits DataCommon
                 CheckLicNumber = False
             End If
         Catch ex As Exception
-            Throw (VSTLError(ex, "CheckLicNumber", gModuleName, True))
+            Throw (LANVOVEXError(ex, "CheckLicNumber", gModuleName, True))
         End Try
     End Function
 
@@ -131,7 +131,7 @@ Public Class dBidderMst : Inherits DataCommon
             rsBidderMaster = OpenDataTable(sSQL, TableName, True)
             Return rsBidderMaster
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetUnAuthorisedList", gModuleName, True))
+            Throw (LANVOVEXError(ex, "GetUnAuthorisedList", gModuleName, True))
         End Try
 
     End Function
@@ -147,7 +147,7 @@ Public Class dBidderMst : Inherits DataCommon
             rs = OpenDataTable(sSQL, TableName, True)
             Return rs
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetRecordByLicNo", gModuleName, True))
+            Throw (LANVOVEXError(ex, "GetRecordByLicNo", gModuleName, True))
         End Try
     End Function
 

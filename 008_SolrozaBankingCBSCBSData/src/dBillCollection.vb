@@ -16,7 +16,7 @@ Public Class dBillCollection : Inherits DataCommon
             If sQuery.Trim = "" Then sSQL = dbHelper.GetSelectQuery(TableName) & " where auto = " & pAuto Else sSQL = sQuery
             rs = OpenDataTable(sSQL, TableName, True)
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetRecord", gModuleName, True))
+            Throw (LANVOVEXError(ex, "GetRecord", gModuleName, True))
         End Try
         Return rs
     End Function
@@ -40,7 +40,7 @@ Public Class dBillCollection : Inherits DataCommon
 
             InsertUpdateRecord = UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetRecord", gModuleName, True))
+            Throw (LANVOVEXError(ex, "GetRecord", gModuleName, True))
         End Try
     End Function
 #End Region
@@ -63,7 +63,7 @@ Public Class dBillCollection : Inherits DataCommon
                 Return False
             End If
         Catch ex As Exception
-            Throw (VSTLError(ex, "CheckFileStatus", gModuleName, True))
+            Throw (LANVOVEXError(ex, "CheckFileStatus", gModuleName, True))
         Finally
             rs = Nothing
         End Try
@@ -90,7 +90,7 @@ Public Class dBillCollection : Inherits DataCommon
             End If
             Return OpenDataTable(sSQL, TableName, True)
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetRSUnAutho", gModuleName, True))
+            Throw (LANVOVEXError(ex, "GetRSUnAutho", gModuleName, True))
         End Try
     End Function
 
@@ -112,7 +112,7 @@ Public Class dBillCollection : Inherits DataCommon
             ExecuteQuery(sSQL, True, 180)
             Return True
         Catch ex As Exception
-            Throw (VSTLError(ex, "UpdateUnAutho", gModuleName, True))
+            Throw (LANVOVEXError(ex, "UpdateUnAutho", gModuleName, True))
         End Try
     End Function
 
@@ -136,7 +136,7 @@ Public Class dBillCollection : Inherits DataCommon
             ExecuteQuery(sSQL, True, 180)
             Return True
         Catch ex As Exception
-            Throw (VSTLError(ex, "RejectRecords", gModuleName, True))
+            Throw (LANVOVEXError(ex, "RejectRecords", gModuleName, True))
         End Try
     End Function
 
@@ -154,7 +154,7 @@ Public Class dBillCollection : Inherits DataCommon
                 GetNextBatchId = 1
             End If
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetNextBatchId", gModuleName, True))
+            Throw (LANVOVEXError(ex, "GetNextBatchId", gModuleName, True))
         End Try
     End Function
     Public Function GetListForPayment(ByVal lngStCustNo As Integer, ByVal lngEndCustNo As Integer, ByVal cStAmt As Decimal, ByVal cEndAmt As Decimal, ByVal strStRefNo As String, ByVal strEndRefNo As String) As DataTable
@@ -207,7 +207,7 @@ Public Class dBillCollection : Inherits DataCommon
             rs = OpenDataTable(sSQL, "", True)
             Return rs
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetListForPayment", gModuleName, True))
+            Throw (LANVOVEXError(ex, "GetListForPayment", gModuleName, True))
         End Try
 
     End Function
@@ -220,7 +220,7 @@ Public Class dBillCollection : Inherits DataCommon
             rsBillCollection = OpenDataTable(sSQL, TableName, True)
             Return rsBillCollection
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetListForPayment", gModuleName, True))
+            Throw (LANVOVEXError(ex, "GetListForPayment", gModuleName, True))
         End Try
 
     End Function

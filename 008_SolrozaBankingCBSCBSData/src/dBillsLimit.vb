@@ -54,7 +54,7 @@ Public Class dBillsLimit
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             dt = Nothing
         End Try
@@ -99,7 +99,7 @@ Public Class dBillsLimit
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordToAutho", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordToAutho", gModuleName)
         Finally
             dt = Nothing
         End Try
@@ -139,7 +139,7 @@ Public Class dBillsLimit
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsRecInHist", gModuleName)
+            Throw LANVOVEXError(ex, "InsRecInHist", gModuleName)
         Finally
             dt = Nothing
         End Try
@@ -176,7 +176,7 @@ Public Class dBillsLimit
             RestoreFromHist = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RestoreFromHist", gModuleName)
+            Throw LANVOVEXError(ex, "RestoreFromHist", gModuleName)
         End Try
     End Function
 
@@ -195,7 +195,7 @@ Public Class dBillsLimit
             DeleteFromHist = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteFromHist", gModuleName)
+            Throw LANVOVEXError(ex, "DeleteFromHist", gModuleName)
         End Try
     End Function
 
@@ -204,7 +204,7 @@ Public Class dBillsLimit
             InsertUpdateRecord = UpdateDataTable(dt)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
 
     End Function
@@ -228,7 +228,7 @@ Public Class dBillsLimit
             Return OpenDataTable(strSql, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBillsLimitList", gModuleName)
+            Throw LANVOVEXError(ex, "GetBillsLimitList", gModuleName)
         End Try
     End Function
 

@@ -18,7 +18,7 @@ Public Class dBimbMaster
 
             dt = OpenDataTable(sSql, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
         Return dt
     End Function
@@ -45,7 +45,7 @@ Public Class dBimbMaster
             InsertUpdateRecord = UpdateDataTable(dt)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
 
     End Function
@@ -60,7 +60,7 @@ Public Class dBimbMaster
 
             dt = OpenDataTable(sSql, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
         Return dt
     End Function
@@ -85,7 +85,7 @@ Public Class dBimbMaster
             End If
             dt = OpenDataTable(sSql, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
         Return dt
     End Function
@@ -101,7 +101,7 @@ Public Class dBimbMaster
             ExecuteQuery(InsertSQL)
             RetVal = True
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteBimb", gModuleName)
+            Throw LANVOVEXError(ex, "DeleteBimb", gModuleName)
         End Try
         Return RetVal
     End Function

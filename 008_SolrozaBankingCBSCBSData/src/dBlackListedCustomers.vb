@@ -18,7 +18,7 @@ Public Class dBlackListedCustomers
 
             Return OpenDataTable(sSql, TableName)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecord", gModuleName)
+            Throw LANVOVEXError(exp, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function GetRecordByCustNo(ByRef pCustNo As Integer) As DataTable
@@ -27,7 +27,7 @@ Public Class dBlackListedCustomers
             strSQL = dbHelper.GetSelectQuery(TableName) & " where CustomerNumber = " & pCustNo & " and status <>9 "
             Return OpenDataTable(strSQL, TableName)
         Catch e As Exception
-            Throw VSTLError(e, "GetRecordByCustNo", gModuleName)
+            Throw LANVOVEXError(e, "GetRecordByCustNo", gModuleName)
         End Try
     End Function
     Public Function CheckBlackListed(pCustNo As Integer) As Boolean
@@ -44,7 +44,7 @@ Public Class dBlackListedCustomers
 
             End If
         Catch exp As Exception
-            Throw VSTLError(exp, "CheckBlackListed", gModuleName)
+            Throw LANVOVEXError(exp, "CheckBlackListed", gModuleName)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef dt As DataTable) As Boolean
@@ -62,10 +62,10 @@ Public Class dBlackListedCustomers
                 Return UpdateDataTable(dt)
 
             Catch exp As Exception
-                Throw VSTLError(exp, "InsertUpdateRecord", gModuleName)
+                Throw LANVOVEXError(exp, "InsertUpdateRecord", gModuleName)
             End Try
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     Public Function GetRecord(ByVal FirstName As String, ByVal MiddleName As String, ByVal LastName As String, ByVal LicenceNo As String, ByVal PassportNumber As String, ByVal PAN As String, Optional tazkiraNo As String = "", Optional ByVal strPhone As String = "", Optional ByVal strCellPhone As String = "", Optional ByVal strOffPhone As String = "") As DataTable
@@ -116,7 +116,7 @@ Public Class dBlackListedCustomers
             strSQL = strSQL & ")"
             Return OpenDataTable(strSQL)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function GetRecordBusiness(ByVal Name As String, ByVal RegistrationNo As String, ByVal PAN As String, Optional ByVal strPhone As String = "", Optional ByVal strCellPhone As String = "", Optional ByVal strOffPhone As String = "") As DataTable
@@ -147,7 +147,7 @@ Public Class dBlackListedCustomers
             strSQL = strSQL & ")"
             Return OpenDataTable(strSQL)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordBusiness", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordBusiness", gModuleName)
         End Try
     End Function
     Public Function GetList(ByVal InstrId As Integer, Optional ByVal incDeleted As Boolean = False, Optional ByVal strCon As String = "") As DataTable
@@ -170,7 +170,7 @@ Public Class dBlackListedCustomers
             Return OpenDataTable(strSQL, TableName)
 
         Catch exp As Exception
-            Throw VSTLError(exp, "GetList", gModuleName)
+            Throw LANVOVEXError(exp, "GetList", gModuleName)
         End Try
     End Function
 
@@ -211,7 +211,7 @@ Public Class dBlackListedCustomers
             End If
             Return OpenDataTable(strSql, TableName)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetListAuthorisation", gModuleName)
+            Throw LANVOVEXError(exp, "GetListAuthorisation", gModuleName)
         End Try
     End Function
 
@@ -225,7 +225,7 @@ Public Class dBlackListedCustomers
                           & " and " & GetIsNullForSQL() & "(b.unmarkspr,0)=0 and b.unmarkdate is not null "
             Return OpenDataTable(strSql, TableName)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetListUnMarkAuthorisation", gModuleName)
+            Throw LANVOVEXError(exp, "GetListUnMarkAuthorisation", gModuleName)
         End Try
     End Function
 
@@ -240,7 +240,7 @@ Public Class dBlackListedCustomers
             End If
         Catch exp As Exception
             GetNextCode = 0
-            Throw VSTLError(exp, "GetNextCode", gModuleName)
+            Throw LANVOVEXError(exp, "GetNextCode", gModuleName)
         Finally
             dt = Nothing
         End Try
@@ -427,7 +427,7 @@ Public Class dBlackListedCustomers
             Next
 
         Catch exp As Exception
-            Throw VSTLError(exp, "SaveBlackListedXMLFile", gModuleName)
+            Throw LANVOVEXError(exp, "SaveBlackListedXMLFile", gModuleName)
         End Try
     End Sub
     Public Function GetRecForName(ByVal FirstName As String, ByVal MiddleName As String, ByVal LastName As String, Optional ByVal strFatherName As String = "") As DataTable
@@ -469,7 +469,7 @@ Public Class dBlackListedCustomers
             strSQL = strSQL & ")"
             Return OpenDataTable(strSQL)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecForName", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecForName", gModuleName)
         End Try
     End Function
     Public Function InsertDataForBlackListCustomer(CustNo As Integer, FirstName As String, MiddleName As String, LastName As String, TrnDate As Date, pBranchcode As Integer, pOpr As Integer, pTerminalid As Integer, Optional strBlackListedRemarks As String = "") As Integer
@@ -480,7 +480,7 @@ Public Class dBlackListedCustomers
                 Return ExecuteQuery(strSQL)
             End If
         Catch exp As Exception
-            Throw VSTLError(exp, "InsertDataForBlackListCustomer", gModuleName)
+            Throw LANVOVEXError(exp, "InsertDataForBlackListCustomer", gModuleName)
         End Try
     End Function
     Public Function GetBlackListedRemarks(lngCustno As Long) As String
@@ -493,7 +493,7 @@ Public Class dBlackListedCustomers
                 Return valTemp
             End If
         Catch exp As Exception
-            Throw VSTLError(exp, "GetBlackListedRemarks", gModuleName)
+            Throw LANVOVEXError(exp, "GetBlackListedRemarks", gModuleName)
         End Try
     End Function
 

@@ -31,7 +31,7 @@ Public Class dBondControl
             sSQL = dbHelper.GetSelectQuery(TableName) & " WHERE Code = " & Code & " AND " & GetIsNullForSQL() & "(Status,0) <> 9 "
             dt = OpenDataTable(sSQL, TableName)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecord", gModuleName)
+            Throw LANVOVEXError(exp, "GetRecord", gModuleName)
         End Try
 
         Return dt
@@ -62,7 +62,7 @@ Public Class dBondControl
 
             Return UpdateDataTable(dt)
         Catch exp As Exception
-            Throw VSTLError(exp, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(exp, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -79,7 +79,7 @@ Public Class dBondControl
             sSQL = dbHelper.GetSelectQuery(TableName) & " WHERE UPPER(Currency) = '" & CurrencyCode.Trim.ToUpper.Replace("'", "''") & "' AND " & GetIsNullForSQL() & "(Status,0) <> 9 "
             dt = OpenDataTable(sSQL, TableName)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetList", gModuleName)
+            Throw LANVOVEXError(exp, "GetList", gModuleName)
         End Try
 
         Return dt
@@ -100,7 +100,7 @@ Public Class dBondControl
             ExecuteQuery(sSQL)
             DeleteRecord = True
         Catch exp As Exception
-            Throw VSTLError(exp, "DeleteRecord", gModuleName)
+            Throw LANVOVEXError(exp, "DeleteRecord", gModuleName)
         End Try
     End Function
 
@@ -132,7 +132,7 @@ Public Class dBondControl
                      sQuery & " group by d.depositdate order by d.depositdate "
             dt = OpenDataTable(sSQL, TableName)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetListForCalculation", gModuleName)
+            Throw LANVOVEXError(exp, "GetListForCalculation", gModuleName)
         End Try
 
         Return dt
@@ -160,7 +160,7 @@ Public Class dBorrowerMaster
             Return OpenDataTable(sQuery, TableName)
 
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecord", gModuleName)
+            Throw LANVOVEXError(exp, "GetRecord", gModuleName)
         End Try
 
     End Function
@@ -173,7 +173,7 @@ Public Class dBorrowerMaster
         Try
             Return UpdateDataTable(dt)
         Catch exp As Exception
-            Throw VSTLError(exp, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(exp, "InsertUpdateRecord", gModuleName)
         End Try
 
     End Function

@@ -27,7 +27,7 @@ Public Class dBrGradeAcTypeCharges
 			GetRecord = OpenDataTable(sQuery, TableName, True)
 			
 		Catch exc As Exception
-			Throw VSTLError(exc, "GetRecord", gModuleName, True)
+			Throw LANVOVEXError(exc, "GetRecord", gModuleName, True)
 		End Try
 	End Function
 	
@@ -37,7 +37,7 @@ Public Class dBrGradeAcTypeCharges
                GetRecordByAuto = OpenDataTable(sQuery, TableName, True)
 
            Catch exc As Exception
-               Throw VSTLError(exc, "GetRecord", gModuleName, True)
+               Throw LANVOVEXError(exc, "GetRecord", gModuleName, True)
            End Try
        End Function
 	
@@ -51,7 +51,7 @@ Public Class dBrGradeAcTypeCharges
 			GetRecordForBrGradeAcType = OpenDataTable(sQuery, TableName, True)
 			
 		Catch exc As Exception
-			Throw VSTLError(exc, "GetRecordForBrGradeAcType", gModuleName, True)
+			Throw LANVOVEXError(exc, "GetRecordForBrGradeAcType", gModuleName, True)
 		End Try
 	End Function
 	
@@ -73,7 +73,7 @@ Public Class dBrGradeAcTypeCharges
 			InsertUpdateRecord = UpdateDataTable(dt, True)
 			
 		Catch exc As Exception
-			Throw VSTLError(exc, "InsertUpdateRecord", gModuleName, True)
+			Throw LANVOVEXError(exc, "InsertUpdateRecord", gModuleName, True)
 		End Try
 	End Function
 	
@@ -86,7 +86,7 @@ Public Class dBrGradeAcTypeCharges
 			GetChosenChargesForBrGrAcType = OpenDataTable(sqlstr, TableName, True)
 			
 		Catch exc As Exception
-			Throw VSTLError(exc, "GetChosenChargesForBrGrAcType", gModuleName, True)
+			Throw LANVOVEXError(exc, "GetChosenChargesForBrGrAcType", gModuleName, True)
 		End Try
 	End Function
 	
@@ -102,7 +102,7 @@ Public Class dBrGradeAcTypeCharges
 			GetChargesForBrGrAcType = OpenDataTable(sqlstr, TableName, True)
 			
 		Catch exc As Exception
-			Throw VSTLError(exc, "GetChargesForBrGrAcType", gModuleName, True)
+			Throw LANVOVEXError(exc, "GetChargesForBrGrAcType", gModuleName, True)
 		End Try
 	End Function
 	
@@ -122,7 +122,7 @@ Public Class dBrGradeAcTypeCharges
 			End If
 			
 		Catch exc As Exception
-			Throw VSTLError(exc, "GetChosenChargesForBrGrAcType", gModuleName, True)
+			Throw LANVOVEXError(exc, "GetChosenChargesForBrGrAcType", gModuleName, True)
 		End Try
 	End Function
 	
@@ -134,7 +134,7 @@ Public Class dBrGradeAcTypeCharges
 			GetListForPatternNos = OpenDataTable(sqlstr, TableName, True)
 			
 		Catch exc As Exception
-			Throw VSTLError(exc, "GetListForPatternNos", gModuleName, True)
+			Throw LANVOVEXError(exc, "GetListForPatternNos", gModuleName, True)
 		End Try
 	End Function
 	
@@ -174,7 +174,7 @@ Public Class dBrGradeAcTypeCharges
 			CopyEntries = True
 			
 		Catch exc As Exception
-			Throw VSTLError(exc, "CopyEntries", gModuleName, True)
+			Throw LANVOVEXError(exc, "CopyEntries", gModuleName, True)
 			
 		Finally
 			rsNew = Nothing
@@ -191,7 +191,7 @@ Public Class dBrGradeAcTypeCharges
 			CancelCopyEntries = True
 			
 		Catch exc As Exception
-			Throw VSTLError(exc, "CancelCopyEntries", gModuleName, True)
+			Throw LANVOVEXError(exc, "CancelCopyEntries", gModuleName, True)
 		End Try
 	End Function
 	
@@ -221,7 +221,7 @@ Public Class dBrGradeAcTypeCharges
 			End If
 			
 		Catch exc As Exception
-			Throw VSTLError(exc, "IsPeriodical", gModuleName, True)
+			Throw LANVOVEXError(exc, "IsPeriodical", gModuleName, True)
 		Finally
 			rsTemp = Nothing
 		End Try
@@ -234,7 +234,7 @@ Public Class dBrGradeAcTypeCharges
 			GetRecordByGradeAcTypeCurrency = OpenDataTable(TempSqlQuery, TableName, True)
 			
 		Catch exc As Exception
-			Throw VSTLError(exc, "GetRecordForBrGradeAcType", gModuleName, True)
+			Throw LANVOVEXError(exc, "GetRecordForBrGradeAcType", gModuleName, True)
 		End Try
 	End Function
 	
@@ -245,7 +245,7 @@ Public Class dBrGradeAcTypeCharges
 			GetRecord = OpenDataTable(TempSqlQuery, TableName, True)
 			
 		Catch exc As Exception
-			Throw VSTLError(exc, "GetRecord", gModuleName, True)
+			Throw LANVOVEXError(exc, "GetRecord", gModuleName, True)
 		End Try
 	End Function
 	Public Function GetRecordByGradeCurrency(ByVal pBrGradeId As Integer, ByVal CurrenctCode As String) As DataTable
@@ -255,7 +255,7 @@ Public Class dBrGradeAcTypeCharges
 			GetRecordByGradeCurrency = OpenDataTable(TempSqlQuery, TableName, True)
 			
 		Catch exc As Exception
-			Throw VSTLError(exc, "GetRecordByGradeCurrency", gModuleName, True)
+			Throw LANVOVEXError(exc, "GetRecordByGradeCurrency", gModuleName, True)
 		End Try
 	End Function
 	
@@ -265,7 +265,7 @@ Public Class dBrGradeAcTypeCharges
 			pRowsAffected = ExecuteQuery(SqlQuery, True, 180)
 			ExecCmd = True
 		Catch exc As Exception
-			Throw VSTLError(exc, "ExecCmd", gModuleName, True)
+			Throw LANVOVEXError(exc, "ExecCmd", gModuleName, True)
 		End Try
 		
 	End Function

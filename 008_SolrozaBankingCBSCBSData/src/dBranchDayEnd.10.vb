@@ -516,7 +516,7 @@ Partial Public Class dBranchDayEnd
             Return RsTemp1
         Catch myerror As Exception
             ' Any failure is rethrown wrapped with this method's name and the module name.
-            Throw VSTLError(myerror, "GetCashBookRs", gModuleName, True)
+            Throw LANVOVEXError(myerror, "GetCashBookRs", gModuleName, True)
         Finally
             If DBType <> DataBaseTypeEnum.SQLSERVER Then
                 DropTableExist(CBTable1, True)

@@ -32,7 +32,7 @@ Partial Public Class dBranchDayEnd : Inherits DataCommon
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthoCustCreditLine", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUnAuthoCustCreditLine", gModuleName, True)
         Finally
             o_CustCredit = Nothing
         End Try
@@ -49,7 +49,7 @@ Partial Public Class dBranchDayEnd : Inherits DataCommon
             rtnlgBCNos = odTrnRemitDetails.GetTotalNonPrintedInstrument(pBranchId, pTrnDate, "BC", dTrnRemitDetails.BankSelectionEnum.OwnBranch)
             odTrnRemitDetails = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTotalNosDDBCInstrNotPrinted", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetTotalNosDDBCInstrNotPrinted", gModuleName, True)
         End Try
     End Function
 
@@ -86,7 +86,7 @@ Partial Public Class dBranchDayEnd : Inherits DataCommon
                 Return 0
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedFDList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedFDList", gModuleName, True)
         Finally
             dtFDUnAuth = Nothing
         End Try
@@ -109,7 +109,7 @@ Partial Public Class dBranchDayEnd : Inherits DataCommon
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedAcClosingEntries", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedAcClosingEntries", gModuleName, True)
         End Try
     End Function
 
@@ -325,7 +325,7 @@ Partial Public Class dBranchDayEnd : Inherits DataCommon
                 End If
             End If
             DBC = Nothing
-            Throw VSTLError(ex, "BranchPLBalUpdateForYearEnd", gModuleName, True)
+            Throw LANVOVEXError(ex, "BranchPLBalUpdateForYearEnd", gModuleName, True)
 
         Finally
         End Try
@@ -428,7 +428,7 @@ Partial Public Class dBranchDayEnd : Inherits DataCommon
 
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "BranchPLBalUpdateForBackDatedYearEnd", gModuleName, True)
+            Throw LANVOVEXError(ex, "BranchPLBalUpdateForBackDatedYearEnd", gModuleName, True)
         Finally
         End Try
     End Function
@@ -531,7 +531,7 @@ Partial Public Class dBranchDayEnd : Inherits DataCommon
             dt = OpenDataTable(sSQLString, dBranchDayEnd.TableName, True)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "DraftGLBalUpdateForYearEnd", gModuleName, True)
+            Throw LANVOVEXError(ex, "DraftGLBalUpdateForYearEnd", gModuleName, True)
         End Try
     End Function
 

@@ -66,7 +66,7 @@ Partial Public Class dBranchDayEnd
 
             GetCashPositionOfBranches = OpenDataTable(sql2, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCashPositionOfBranches", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCashPositionOfBranches", gModuleName, True)
         End Try
     End Function
 
@@ -85,7 +85,7 @@ Partial Public Class dBranchDayEnd
             strSql = strSql & "select a.acno,a.name,a.currencycode,g.clearbalance,u.alphacode,u.name as username from users u,accounts a,accountmaster g,CashierAccounts ca Where ca.CashierId=u.Code and ca.tellerglacno = a.Acno And a.Acno = g.Acno and " & GetIsNullForSQL() & "(g.clearbalance,0)<>0 and u.branchcode=" & pBranchCode & " and ca.tellerglacno not in(select glacno from atmdetails)"
             CheckTellerGLAcClosingBalance = OpenDataTable(strSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckTellerGLAcClosingBalance", gModuleName, True)
+            Throw LANVOVEXError(ex, "CheckTellerGLAcClosingBalance", gModuleName, True)
         End Try
     End Function
 #End Region
@@ -157,7 +157,7 @@ Partial Public Class dBranchDayEnd
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetDABReport", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetDABReport", gModuleName, True)
 
         End Try
 
@@ -192,7 +192,7 @@ Partial Public Class dBranchDayEnd
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetClosingBalBrWise", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetClosingBalBrWise", gModuleName, True)
         End Try
     End Function
 

@@ -13,7 +13,7 @@ Partial Public Class dBranchDayEnd
     ''' <summary>
     ''' Builds the manager day-end report for pTrnDate. It returns the filled report with
     ''' blndata True, or Nothing with blndata False when there are no account rows. Errors are
-    ''' wrapped by VSTLError and thrown again.
+    ''' wrapped by LANVOVEXError and thrown again.
     ''' </summary>
     Public Function GetMgrDayRpt(ByRef blndata As Boolean, ByVal pTrnDate As Date, ByVal mworkingdate As Date, ByVal userid As String, ByVal terminalid As Integer, Optional ByVal pCurrencyCode As String = "USD") As CrystalDecisions.CrystalReports.Engine.ReportDocument
 
@@ -277,7 +277,7 @@ Partial Public Class dBranchDayEnd
             blndata = True
             GetMgrDayRpt = B.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMgrDayRpt", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetMgrDayRpt", gModuleName, True)
         Finally
             ' The report is closed and disposed only when blndata is not True. On success the
             ' caller gets it open and owns it. If an exception comes before blndata is set,

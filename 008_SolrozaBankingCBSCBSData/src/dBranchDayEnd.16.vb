@@ -674,9 +674,9 @@ Partial Public Class dBranchDayEnd
 
             Return tbl
         Catch ex As Exception
-            ' Failures are rethrown wrapped by VSTLError. The Finally block still runs, so scratch
+            ' Failures are rethrown wrapped by LANVOVEXError. The Finally block still runs, so scratch
             ' tables are dropped on both outcomes.
-            Throw VSTLError(ex, "GetManagerDayEndData", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetManagerDayEndData", gModuleName, True)
         Finally
             ' On Oracle the scratch tables are ordinary tables, so this block is the only thing
             ' that removes them. SQL Server # tables also disappear when the session ends.

@@ -38,7 +38,7 @@ Partial Public Class dBranchDayEnd
         Catch ex As Exception
             ' Failures are wrapped with the method and module names and rethrown, so a failed
             ' check never reports a zero count.
-            Throw VSTLError(ex, "GetECSCreditUnAuthorisedListForDayEnd", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetECSCreditUnAuthorisedListForDayEnd", gModuleName, True)
         End Try
     End Function
     '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
@@ -61,7 +61,7 @@ Partial Public Class dBranchDayEnd
                 GetECSDebitUnAuthorisedListForDayEnd = lIntRetId
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetECSDebitUnAuthorisedListForDayEnd", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetECSDebitUnAuthorisedListForDayEnd", gModuleName, True)
         End Try
     End Function
     '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
@@ -82,7 +82,7 @@ Partial Public Class dBranchDayEnd
                 GetCFATransactionBorrowing = lIntRetId
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCFATransactionBorrowing", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCFATransactionBorrowing", gModuleName, True)
         End Try
     End Function
     '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
@@ -101,7 +101,7 @@ Partial Public Class dBranchDayEnd
                 GetCFATransactionAdvance = lIntRetId
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCFATransactionAdvance", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCFATransactionAdvance", gModuleName, True)
         End Try
     End Function
     '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
@@ -127,7 +127,7 @@ Partial Public Class dBranchDayEnd
                 GetPendingTellerToTellerAck = lIntRetId
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPendingTellerToTellerAck", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetPendingTellerToTellerAck", gModuleName, True)
         End Try
     End Function
     '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
@@ -148,7 +148,7 @@ Partial Public Class dBranchDayEnd
                 GetPendingCurrencyConversionPayments = lIntRetId
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPendingCurrencyConversionPayments", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetPendingCurrencyConversionPayments", gModuleName, True)
         End Try
     End Function
     '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''

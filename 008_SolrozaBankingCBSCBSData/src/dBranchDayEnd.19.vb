@@ -582,7 +582,7 @@ Partial Public Class dBranchDayEnd
         Catch ex As Exception
             ' The error is wrapped with the method and module names and rethrown, so callers never
             ' get a partial report.
-            Throw VSTLError(ex, "GetDailyReportData", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetDailyReportData", gModuleName, True)
         End Try
 
     End Function

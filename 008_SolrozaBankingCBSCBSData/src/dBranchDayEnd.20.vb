@@ -258,7 +258,7 @@ Partial Public Class dBranchDayEnd
 
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDailyReportDataForDayEnd", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetDailyReportDataForDayEnd", gModuleName, True)
         End Try
 
     End Function
@@ -279,7 +279,7 @@ Partial Public Class dBranchDayEnd
             End If
             Return CType(PQueue, Integer)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPendingTellerToTellerAck", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetPendingTellerToTellerAck", gModuleName, True)
         End Try
     End Function
 
@@ -322,7 +322,7 @@ Partial Public Class dBranchDayEnd
 
             Return dtCustSignPhoto
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCustSignPhotoNotRecd", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCustSignPhotoNotRecd", gModuleName, True)
         End Try
     End Function
 

@@ -14,7 +14,7 @@ Partial Public Class dBranchDayEnd
 
     ''' <summary>
     ''' Builds the seven-row dormant deposit return and binds it to the Crystal report. blndata is
-    ''' set True once the rows are built. Any exception is wrapped by VSTLError and rethrown.
+    ''' set True once the rows are built. Any exception is wrapped by LANVOVEXError and rethrown.
     ''' </summary>
     Public Function GetUnClaimedDeposit(ByRef blndata As Boolean, ByVal pTrnDate As Date, ByVal workingdate As Date, ByVal userid As String, ByVal terminalid As Integer) As ReportDocument
         Dim sSql As New StringBuilder
@@ -357,7 +357,7 @@ Partial Public Class dBranchDayEnd
             blndata = True
             Return objReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnClaimedDeposit", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUnClaimedDeposit", gModuleName, True)
         End Try
     End Function
 End Class

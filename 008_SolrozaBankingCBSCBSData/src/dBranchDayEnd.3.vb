@@ -31,7 +31,7 @@ Partial Public Class dBranchDayEnd
         Catch ex As Exception
             ' Any failure, including a bad query, is wrapped with the method and module names and
             ' rethrown. It is never turned into a zero count.
-            Throw VSTLError(ex, "GetRecordCount", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordCount", gModuleName, True)
         Finally
             dt = Nothing
         End Try
@@ -51,7 +51,7 @@ Partial Public Class dBranchDayEnd
             CreditCashUnAuthoVouchers = GetRecordCount(sQuery)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CreditCashUnAuthoVouchers", gModuleName, True)
+            Throw LANVOVEXError(ex, "CreditCashUnAuthoVouchers", gModuleName, True)
         End Try
 
     End Function
@@ -68,7 +68,7 @@ Partial Public Class dBranchDayEnd
             DebitCashUnAuthoVouchers = GetRecordCount(sQuery)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "DebitCashUnAuthoVouchers", gModuleName, True)
+            Throw LANVOVEXError(ex, "DebitCashUnAuthoVouchers", gModuleName, True)
         End Try
 
     End Function
@@ -83,7 +83,7 @@ Partial Public Class dBranchDayEnd
             DebitClearingUnAuthoVouchers = GetRecordCount(sQuery)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "DebitClearingUnAuthoVouchers", gModuleName, True)
+            Throw LANVOVEXError(ex, "DebitClearingUnAuthoVouchers", gModuleName, True)
         End Try
 
     End Function
@@ -103,7 +103,7 @@ Partial Public Class dBranchDayEnd
             TermDepositUnAuthoVouchers = GetRecordCount(sQuery)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "TermDepositUnAuthoVouchers", gModuleName, True)
+            Throw LANVOVEXError(ex, "TermDepositUnAuthoVouchers", gModuleName, True)
         End Try
 
     End Function
@@ -131,7 +131,7 @@ Partial Public Class dBranchDayEnd
             TransferUnAuthoVouchers = GetRecordCount(sQuery, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "TransferUnAuthoVouchers", gModuleName, True)
+            Throw LANVOVEXError(ex, "TransferUnAuthoVouchers", gModuleName, True)
         End Try
 
     End Function
@@ -179,7 +179,7 @@ Partial Public Class dBranchDayEnd
             ValidTrnUnMarkSprVouchers = GetRecordCount(sQuery)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ValidTrnUnMarkSprVouchers", gModuleName, True)
+            Throw LANVOVEXError(ex, "ValidTrnUnMarkSprVouchers", gModuleName, True)
         End Try
 
     End Function
@@ -199,7 +199,7 @@ Partial Public Class dBranchDayEnd
             AccountsUnAuthoVouchers = GetRecordCount(sQuery)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "AccountsUnAuthoVouchers", gModuleName, True)
+            Throw LANVOVEXError(ex, "AccountsUnAuthoVouchers", gModuleName, True)
         End Try
 
     End Function
@@ -220,7 +220,7 @@ Partial Public Class dBranchDayEnd
             CustomersUnAuthoVouchers = GetRecordCount(sQuery)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CustomersUnAuthoVouchers", gModuleName, True)
+            Throw LANVOVEXError(ex, "CustomersUnAuthoVouchers", gModuleName, True)
         End Try
 
     End Function
@@ -242,7 +242,7 @@ Partial Public Class dBranchDayEnd
             End Select
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ChequeBookUnAuthoVouchers", gModuleName, True)
+            Throw LANVOVEXError(ex, "ChequeBookUnAuthoVouchers", gModuleName, True)
         Finally
             udtdChequeBook = Nothing
             udtdCustomerInwardChqTrn = Nothing
@@ -259,7 +259,7 @@ Partial Public Class dBranchDayEnd
             StopPaymentUnAuthoVouchers = udtdStopPayment.GetUnAuthorisedListForDayEnd(BranchID, iSp_RvTp)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "StopPaymentUnAuthoVouchers", gModuleName, True)
+            Throw LANVOVEXError(ex, "StopPaymentUnAuthoVouchers", gModuleName, True)
         End Try
 
     End Function
@@ -273,7 +273,7 @@ Partial Public Class dBranchDayEnd
             LimitAddCorrUnAuthoVouchers = udtLimitAcc.GetUnAuthorisedListForDayEnd(BranchID, iELmtTp)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "LimitAddCorrUnAuthoVouchers", gModuleName, True)
+            Throw LANVOVEXError(ex, "LimitAddCorrUnAuthoVouchers", gModuleName, True)
         End Try
 
     End Function
@@ -287,7 +287,7 @@ Partial Public Class dBranchDayEnd
             LienNotingCancelUnAuthoVouchers = udtLien.GetUnAuthorisedListForDayEnd(BranchID, iELienTp)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "LienNotingCancelUnAuthoVouchers", gModuleName, True)
+            Throw LANVOVEXError(ex, "LienNotingCancelUnAuthoVouchers", gModuleName, True)
         End Try
 
     End Function
@@ -301,7 +301,7 @@ Partial Public Class dBranchDayEnd
             StandingInstrUnAuthoVouchers = udtdStdInstruction.GetUnAuthorisedListForDayEnd(BranchID, iSITp)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "StandingInstrUnAuthoVouchers", gModuleName, True)
+            Throw LANVOVEXError(ex, "StandingInstrUnAuthoVouchers", gModuleName, True)
         End Try
 
     End Function
@@ -314,7 +314,7 @@ Partial Public Class dBranchDayEnd
             CashierTrnUnAuthoVouchers = udtdCshierTrn.GetUnAuthorisedListForDayEnd(BranchID)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CashierTrnUnAuthoVouchers", gModuleName, True)
+            Throw LANVOVEXError(ex, "CashierTrnUnAuthoVouchers", gModuleName, True)
         End Try
 
     End Function
@@ -327,7 +327,7 @@ Partial Public Class dBranchDayEnd
             OCCBookingPurchUnAuthoVouchers = udtdocc.GetUnAuthoList(iBillsTp, BranchID)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "OCCBookingPurchUnAuthoVouchers", gModuleName, True)
+            Throw LANVOVEXError(ex, "OCCBookingPurchUnAuthoVouchers", gModuleName, True)
         End Try
 
     End Function
@@ -340,7 +340,7 @@ Partial Public Class dBranchDayEnd
             OBCBkPurchDiscUnAuthoVouchers = udtdocc.GetUnAuthoList(iBillsTp, BranchID)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "OBCBkPurchDiscUnAuthoVouchers", gModuleName, True)
+            Throw LANVOVEXError(ex, "OBCBkPurchDiscUnAuthoVouchers", gModuleName, True)
         End Try
 
     End Function
@@ -353,7 +353,7 @@ Partial Public Class dBranchDayEnd
             OCCOBCReceiveUnAuthoVouchers = udtdOCCOBCReceive.GetUnAuthoList(iBillsTp, BranchID)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "OCCOBCReceiveUnAuthoVouchers", gModuleName, True)
+            Throw LANVOVEXError(ex, "OCCOBCReceiveUnAuthoVouchers", gModuleName, True)
         End Try
 
     End Function
@@ -369,7 +369,7 @@ Partial Public Class dBranchDayEnd
             ICCBkgCancelUnAuthoVouchers = mCount
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ICCBkgCancelUnAuthoVouchers", gModuleName, True)
+            Throw LANVOVEXError(ex, "ICCBkgCancelUnAuthoVouchers", gModuleName, True)
         Finally
             udtdICC = Nothing
         End Try
@@ -384,7 +384,7 @@ Partial Public Class dBranchDayEnd
             IBCBkgCancelRcvUnAuthoVouchers = udtdIBC.GetUnAuthoList(iBillsTp, BranchID)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IBCBkgCancelRcvUnAuthoVouchers", gModuleName, True)
+            Throw LANVOVEXError(ex, "IBCBkgCancelRcvUnAuthoVouchers", gModuleName, True)
         End Try
 
     End Function
@@ -400,7 +400,7 @@ Partial Public Class dBranchDayEnd
             ICCIBCRemitUnAuthoVouchers = mCount
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ICCIBCRemitUnAuthoVouchers", gModuleName, True)
+            Throw LANVOVEXError(ex, "ICCIBCRemitUnAuthoVouchers", gModuleName, True)
         Finally
             udtdICCRemittance = Nothing
         End Try
@@ -552,7 +552,7 @@ Partial Public Class dBranchDayEnd
             GetCurrencyWiseEODTotals = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCurrencyWiseEODTotals", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCurrencyWiseEODTotals", gModuleName, True)
         Finally
             If dtTemp IsNot Nothing Then
                 dtTemp.Dispose()

@@ -7,7 +7,7 @@ Partial Public Class dBranchDayEnd
         Dim dtCrDr As DataTable = Nothing
         Dim dtD As DataTable = Nothing
         Try
-            ' The result is set to True up front. Failures are rethrown through VSTLError and are
+            ' The result is set to True up front. Failures are rethrown through LANVOVEXError and are
             ' never returned as False.
             GetBusinessHourEODTotals = True
 
@@ -197,7 +197,7 @@ Partial Public Class dBranchDayEnd
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBusinessHourEODTotals", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetBusinessHourEODTotals", gModuleName, True)
         Finally
             ' Both tables are disposed here, whether the method succeeds or throws.
             If Not dtCrDr Is Nothing Then
@@ -278,7 +278,7 @@ Partial Public Class dBranchDayEnd
             End If
             Return OpenDataTable(mySQL, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBusinessHourEODTotals", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetBusinessHourEODTotals", gModuleName, True)
         Finally
         End Try
     End Function

@@ -71,7 +71,7 @@ Partial Public Class dBranchDayEnd
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTodayStmtPrnAcs", gModuleName)
+            Throw LANVOVEXError(ex, "GetTodayStmtPrnAcs", gModuleName)
         End Try
 
     End Function

@@ -288,7 +288,7 @@ Partial Public Class dBranchDayEnd
             GetSuppleRS = rsR
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSuppleRS", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetSuppleRS", gModuleName, True)
         Finally
             If Not rsR Is Nothing Then rsR = Nothing
             ' Oracle needs the copy dropped by name. On SQL Server, closing the connection removes

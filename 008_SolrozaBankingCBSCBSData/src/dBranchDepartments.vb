@@ -19,7 +19,7 @@ Public Class dBranchDepartments
             End If
             Return OpenDataTable(sSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             sSQL = Nothing
         End Try
@@ -45,7 +45,7 @@ Public Class dBranchDepartments
 
             Return UpdateDataTable(rs)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -61,7 +61,7 @@ Public Class dBranchDepartments
                 Return rs.Rows(0)("AutoNo") + 1
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextCodeForBranch", gModuleName)
+            Throw LANVOVEXError(ex, "GetNextCodeForBranch", gModuleName)
         Finally
             rs = Nothing
 
@@ -81,7 +81,7 @@ Public Class dBranchDepartments
             sSql = sSql & " Order by A.BranchCode, A.Code"
             Return OpenDataTable(sSql)
         Catch ex As Exception
-            VSTLError(ex, "GetBranchDepartmentList", gModuleName)
+            LANVOVEXError(ex, "GetBranchDepartmentList", gModuleName)
         Finally
 
 

@@ -91,7 +91,7 @@ Public Class dBranchGLPL
             If Not blnOnlyBranchGlplUpdate Then BranchGLPL2Balances()
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, TableName, gModuleName)
+            Throw LANVOVEXError(ex, TableName, gModuleName)
         End Try
 
 
@@ -112,7 +112,7 @@ Public Class dBranchGLPL
             ExecuteQuery(sSQL, True, 300)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "BranchGLPL2Balances", gModuleName)
+            Throw LANVOVEXError(ex, "BranchGLPL2Balances", gModuleName)
         End Try
 
     End Function
@@ -127,14 +127,14 @@ Public Class dBranchGLPL
             End If
             Return OpenDataTable(sQuery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef dt As DataTable) As Boolean
         Try
             Return UpdateDataTable(dt)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -173,7 +173,7 @@ Public Class dBranchGLPL
             ExecuteQuery(sSQL)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateBalanceThruTrn", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateBalanceThruTrn", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -195,7 +195,7 @@ Public Class dBranchGLPL
             End If
             Return OpenDataTable(sSQL)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPointerRemitGatewayAc", gModuleName)
+            Throw LANVOVEXError(ex, "GetPointerRemitGatewayAc", gModuleName)
         End Try
     End Function
     Public Function GetBranchCashLimitsForUpdate(ByVal pBranchCode As Integer, ByVal pCurrencyCode As String) As DataTable
@@ -217,7 +217,7 @@ Public Class dBranchGLPL
             ssql.Append(" Order By ab.branchcode,ab.CurrencyCode")
             Return OpenDataTable(ssql.ToString(), TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBranchCashLimitsForUpdate", gModuleName)
+            Throw LANVOVEXError(ex, "GetBranchCashLimitsForUpdate", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -238,7 +238,7 @@ Public Class dBranchGLPL
             sSQL.Append(" Order by br.branchcode")
             Return OpenDataTable(sSQL.ToString)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOCCCashAccountListHavingBalance", gModuleName)
+            Throw LANVOVEXError(ex, "GetOCCCashAccountListHavingBalance", gModuleName)
         Finally
             If sSQL IsNot Nothing Then
                 sSQL.Length = 0
@@ -257,7 +257,7 @@ Public Class dBranchGLPL
 
             Return OpenDataTable(sSQL)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBranchListForAcNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetBranchListForAcNo", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -276,7 +276,7 @@ Public Class dBranchGLPL
 
             ExecuteQuery(sSQL)
         Catch ex As Exception
-            Throw VSTLError(ex, "CreateMissingBranchGLPLAccounts", gModuleName)
+            Throw LANVOVEXError(ex, "CreateMissingBranchGLPLAccounts", gModuleName)
         End Try
     End Sub
 

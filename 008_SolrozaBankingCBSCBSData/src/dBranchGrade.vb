@@ -18,14 +18,14 @@ Public Class dBranchGrade
 			rs = OpenDataTable(sQuery, TableName)
 			Return rs
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetRecord", gModuleName)
+			Throw LANVOVEXError(ex, "GetRecord", gModuleName)
 		End Try
     End Function
 	Public Function InsertUpdateRecord(ByRef dt As DataTable) As Boolean
 		Try
 			Return UpdateDataTable(dt)
 		Catch ex As Exception
-			Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+			Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 		End Try
     End Function
 	Public Function GetList() As DataTable
@@ -35,7 +35,7 @@ Public Class dBranchGrade
 			rs = OpenDataTable(sQuery, TableName)
 			Return rs
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetList", gModuleName)
+			Throw LANVOVEXError(ex, "GetList", gModuleName)
 		End Try
 	End Function
 	''' <summary>
@@ -49,7 +49,7 @@ Public Class dBranchGrade
 			rs = OpenDataTable(sQuery, TableName)
 			AutoNo = Val(rs.Rows(0).Item(0))
 		Catch ex As Exception
-			Throw VSTLError(ex, "AutoNo", gModuleName)
+			Throw LANVOVEXError(ex, "AutoNo", gModuleName)
 		End Try
     End Function
     ''' <summary>
@@ -61,7 +61,7 @@ Public Class dBranchGrade
 
             Return OpenDataTable(sSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRangeOfRecords", gModuleName)
+            Throw LANVOVEXError(ex, "GetRangeOfRecords", gModuleName)
         End Try
     End Function
 End Class

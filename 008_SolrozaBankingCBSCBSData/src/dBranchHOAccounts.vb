@@ -28,7 +28,7 @@ Public Class dBranchHOAccounts
             GetRecord = OpenDataTable(sQuery, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef dt As DataTable) As Boolean
@@ -36,7 +36,7 @@ Public Class dBranchHOAccounts
             'insert or update branchhoaccounts datatable to db
             InsertUpdateRecord = UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     Public Function GetList(ByVal pBranchCode As Integer) As DataTable
@@ -49,7 +49,7 @@ Public Class dBranchHOAccounts
             GetList = dt
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
 
     End Function
@@ -60,7 +60,7 @@ Public Class dBranchHOAccounts
             sQuery = dbHelper.GetSelectQuery("branchhoaccounts") & " where branchcode=" & pBranchCode & " and hoaccountnumber=" & pAcno
             dt = OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByBr_Acno", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByBr_Acno", gModuleName, True)
         End Try
         Return dt
     End Function
@@ -80,7 +80,7 @@ Public Class dBranchHOAccounts
                 If Val(dt.Rows(0).Item(0).ToString) > 0 Then CheckCurrencyAcExists = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckCurrencyAcExists", gModuleName, True)
+            Throw LANVOVEXError(ex, "CheckCurrencyAcExists", gModuleName, True)
         Finally
             dt = Nothing
         End Try
@@ -101,7 +101,7 @@ Public Class dBranchHOAccounts
                 If Val(dt.Rows(0).Item(0).ToString) > 0 Then CheckAcExists = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckAcExists", gModuleName, True)
+            Throw LANVOVEXError(ex, "CheckAcExists", gModuleName, True)
         Finally
             dt = Nothing
         End Try
@@ -242,7 +242,7 @@ Public Class dBranchHOAccounts
                 GetBranchHOAccountsForInterBranch = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBranchHOAccountsForInterBranch", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetBranchHOAccountsForInterBranch", gModuleName, True)
         Finally
             ' Dropping the reference does not change the ByRef outputs already set.
             dt = Nothing
@@ -275,7 +275,7 @@ Public Class dBranchHOAccounts
                 dt = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBranchHOAccountsForEBankInterBranch", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetBranchHOAccountsForEBankInterBranch", gModuleName, True)
         End Try
     End Function
     Public Function GetBranchHOAccountsForATMInterBranch(ByVal pTrnHostBranch As Long, _
@@ -304,7 +304,7 @@ Public Class dBranchHOAccounts
                 dt = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBranchHOAccountsForATMInterBranch", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetBranchHOAccountsForATMInterBranch", gModuleName, True)
         End Try
     End Function
 
@@ -354,7 +354,7 @@ Public Class dBranchHOAccounts
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBranchHOAccount", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetBranchHOAccount", gModuleName, True)
         End Try
     End Sub
 
@@ -391,7 +391,7 @@ Public Class dBranchHOAccounts
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsAcnoOfHObranch", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsAcnoOfHObranch", gModuleName, True)
         End Try
     End Function
 
@@ -414,7 +414,7 @@ Public Class dBranchHOAccounts
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBranchType", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetBranchType", gModuleName, True)
         End Try
     End Function
 
@@ -437,7 +437,7 @@ Public Class dBranchHOAccounts
                 GetHoAcForinterbranch = CLng(CDbl(oValue))
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetHoAcForinterbranch", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetHoAcForinterbranch", gModuleName, True)
         End Try
     End Function
 

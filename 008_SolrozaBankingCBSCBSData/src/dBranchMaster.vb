@@ -6,14 +6,14 @@ Imports Solroza.Banking.CBS.Enums.EnumClass
 ''' Reads and writes BranchMaster and the per-branch rows tied to it, building every query as
 ''' text. Numbers go in as they are, while names, cities and currency codes are upper-cased with
 ''' single quotes doubled before quoting. Where Oracle and SQL Server syntax differ, DBType
-''' chooses the text. Every method passes any exception to VSTLError with its own name and
+''' chooses the text. Every method passes any exception to LANVOVEXError with its own name and
 ''' throws what comes back.
 ''' </summary>
 Public Class dBranchMaster
     Inherits DataCommon
 
     ''' <summary>
-    ''' This module name is handed to VSTLError in every Catch below.
+    ''' This module name is handed to LANVOVEXError in every Catch below.
     ''' </summary>
     Private Const gModuleName As String = "Solroza.Banking.CBS.CBSData.dBranchMaster"
     Private Const TableName As String = "BranchMaster"
@@ -33,7 +33,7 @@ Public Class dBranchMaster
             End If
             GetRecordNew = OpenDataTable(sSql, TableName, True)
         Catch excp As Exception
-            Throw VSTLError(excp, "GetRecordNew", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetRecordNew", gModuleName, True)
         End Try
 
     End Function
@@ -59,7 +59,7 @@ Public Class dBranchMaster
             End If
             GetRecord = OpenDataTable(sSql, TableName, True)
         Catch excp As Exception
-            Throw VSTLError(excp, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetRecord", gModuleName, True)
         End Try
 
     End Function
@@ -122,7 +122,7 @@ Public Class dBranchMaster
             End If
 
         Catch excp As Exception
-            Throw VSTLError(excp, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(excp, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -166,7 +166,7 @@ Public Class dBranchMaster
             GetList = OpenDataTable(sSql, TableName, True)
 
         Catch excp As Exception
-            Throw VSTLError(excp, "GetList", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetList", gModuleName, True)
         End Try
 
     End Function
@@ -193,7 +193,7 @@ Public Class dBranchMaster
             sSql = sSql & " order by code"
             GetListForExport = OpenDataTable(sSql, TableName, True)
         Catch excp As Exception
-            Throw VSTLError(excp, "GetListForExport", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetListForExport", gModuleName, True)
         End Try
 
     End Function
@@ -226,7 +226,7 @@ Public Class dBranchMaster
             GetLastBranch = OpenDataTable(sSql, TableName, True)
 
         Catch excp As Exception
-            Throw VSTLError(excp, "GetLastBranch", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetLastBranch", gModuleName, True)
         End Try
 
     End Function
@@ -248,7 +248,7 @@ Public Class dBranchMaster
                 GetNextCode = 1001
             End If
         Catch excp As Exception
-            Throw VSTLError(excp, "GetNextCode", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetNextCode", gModuleName, True)
         End Try
 
     End Function
@@ -270,7 +270,7 @@ Public Class dBranchMaster
             GetListByOptions = OpenDataTable(sSql, TableName, True)
 
         Catch excp As Exception
-            Throw VSTLError(excp, "GetListByOptions", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetListByOptions", gModuleName, True)
         End Try
 
     End Function
@@ -282,7 +282,7 @@ Public Class dBranchMaster
             ' give one row.
             GetDistinctCityList = OpenDataTable("select distinct(UPPER(city)) from branchmaster order by UPPER(city)", TableName, True)
         Catch excp As Exception
-            Throw VSTLError(excp, "GetDistinctCityList", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetDistinctCityList", gModuleName, True)
         End Try
 
     End Function
@@ -295,7 +295,7 @@ Public Class dBranchMaster
             GetAlphaCodes = OpenDataTable(sSql, TableName, True)
 
         Catch excp As Exception
-            Throw VSTLError(excp, "GetAlphaCodes", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetAlphaCodes", gModuleName, True)
         End Try
 
     End Function
@@ -310,7 +310,7 @@ Public Class dBranchMaster
         Try
             GetBranchesNotCompletedDayEnd = OpenDataTable("select code, name, brtype from BranchMaster where corebankingstatus = 1 and canexecutedayend = 1 and systemlock = 0  and brtype in (5,6,7,9) order by code", TableName, True)
         Catch excp As Exception
-            Throw VSTLError(excp, "GetBranchesNotCompletedDayEnd", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetBranchesNotCompletedDayEnd", gModuleName, True)
         End Try
 
     End Function
@@ -328,7 +328,7 @@ Public Class dBranchMaster
             GetBranchListByCityCode = OpenDataTable(sSql, TableName, True)
 
         Catch excp As Exception
-            Throw VSTLError(excp, "GetBranchListByCityCode", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetBranchListByCityCode", gModuleName, True)
         End Try
 
     End Function
@@ -350,7 +350,7 @@ Public Class dBranchMaster
             GetRecordBySelfBranchCode = OpenDataTable(sSql, TableName, True)
 
         Catch excp As Exception
-            Throw VSTLError(excp, "GetRecordBySelfBranchCode", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetRecordBySelfBranchCode", gModuleName, True)
         End Try
 
     End Function
@@ -372,7 +372,7 @@ Public Class dBranchMaster
             GetRangeOfRecords = OpenDataTable(sSql, TableName, True)
 
         Catch excp As Exception
-            Throw VSTLError(excp, "GetRangeOfRecords", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetRangeOfRecords", gModuleName, True)
         End Try
 
     End Function
@@ -385,7 +385,7 @@ Public Class dBranchMaster
             GetListForBills = OpenDataTable("select code, name from branchmaster order by code", TableName, True)
 
         Catch excp As Exception
-            Throw VSTLError(excp, "GetListForBills", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetListForBills", gModuleName, True)
         End Try
 
     End Function
@@ -403,7 +403,7 @@ Public Class dBranchMaster
             GetListForBankDiary = OpenDataTable(sSql, TableName, True)
 
         Catch excp As Exception
-            Throw VSTLError(excp, "GetListForBankDiary", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetListForBankDiary", gModuleName, True)
         End Try
 
     End Function
@@ -416,7 +416,7 @@ Public Class dBranchMaster
             GetListForBranchesInCoreBanking = OpenDataTable("select code from BranchMaster where corebankingstatus = 1 ", TableName, True)
 
         Catch excp As Exception
-            Throw VSTLError(excp, "GetListForBranchesInCoreBanking", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetListForBranchesInCoreBanking", gModuleName, True)
         End Try
 
     End Function
@@ -427,7 +427,7 @@ Public Class dBranchMaster
             ' A null CityCode comes back as 0.
             GetBranchCityCode = CShort(ExecuteScalar("Select " & GetIsNullForSQL() & "(CityCode,0) From BranchMaster Where Code=" & pBranchId, True))
         Catch excp As Exception
-            Throw VSTLError(excp, "GetBranchCityCode", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetBranchCityCode", gModuleName, True)
         End Try
 
     End Function
@@ -467,7 +467,7 @@ Public Class dBranchMaster
             End If
 
         Catch excp As Exception
-            Throw VSTLError(excp, "GetBranchConnectionStatus", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetBranchConnectionStatus", gModuleName, True)
         Finally
             dt = Nothing
         End Try
@@ -485,7 +485,7 @@ Public Class dBranchMaster
             sSql = "Select B.Code,B.Name,C.Code From BranchMaster B,Cities C Where C.NodalBranchCode=" & pNodalBranch & " And B.CityCode=C.Code Order By B.Code"
             GetBranchListByNodalBranchCities = OpenDataTable(sSql, TableName, True)
         Catch excp As Exception
-            Throw VSTLError(excp, "GetBranchListByNodalBranchCities", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetBranchListByNodalBranchCities", gModuleName, True)
         End Try
     End Function
 
@@ -509,7 +509,7 @@ Public Class dBranchMaster
             End If
 
         Catch excp As Exception
-            Throw VSTLError(excp, "checkSelfBrClgCodeExists", gModuleName, True)
+            Throw LANVOVEXError(excp, "checkSelfBrClgCodeExists", gModuleName, True)
         End Try
     End Function
 
@@ -523,7 +523,7 @@ Public Class dBranchMaster
             GetBranchListByFrom_ToCityCode = OpenDataTable("select code,name from BranchMaster where citycode between " & pFromCityCode & " and " & pToCityCode & " order by code", TableName, True)
 
         Catch excp As Exception
-            Throw VSTLError(excp, "GetBranchListByFrom_ToCityCode", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetBranchListByFrom_ToCityCode", gModuleName, True)
         End Try
 
     End Function
@@ -538,7 +538,7 @@ Public Class dBranchMaster
             GetBranchesCompletedDayEnd = OpenDataTable("select code, name, brtype from BranchMaster where corebankingstatus = 1 and canexecutedayend = 1 and systemlock = 1 and brtype in (5,6,7,9,10) order by code", TableName, True)
             Exit Function
         Catch excp As Exception
-            Throw VSTLError(excp, "GetBranchesCompletedDayEnd", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetBranchesCompletedDayEnd", gModuleName, True)
         End Try
 
     End Function
@@ -575,7 +575,7 @@ Public Class dBranchMaster
             Mark_UnMarkSystemLock = True
 
         Catch excp As Exception
-            Throw VSTLError(excp, "Mark_UnMarkSystemLock", gModuleName, True)
+            Throw LANVOVEXError(excp, "Mark_UnMarkSystemLock", gModuleName, True)
         End Try
     End Function
 
@@ -586,7 +586,7 @@ Public Class dBranchMaster
             strbasecurrency = ExecuteScalar("select " & GetIsNullForSQL() & "(currencycode,'') from BranchMaster where code=" & pBranchCode, True)
             Return strbasecurrency
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBranchBaseCurrency", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetBranchBaseCurrency", gModuleName, True)
         Finally
 
         End Try
@@ -608,7 +608,7 @@ Public Class dBranchMaster
             End If
             GetBranchListForForex = OpenDataTable(strsql, TableName, True)
         Catch excp As Exception
-            Throw VSTLError(excp, "GetBranchListForForex", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetBranchListForForex", gModuleName, True)
         End Try
     End Function
 
@@ -633,7 +633,7 @@ Public Class dBranchMaster
             End If
             GetBranchListByNodalBranchCities = OpenDataTable(sSql, TableName, True)
         Catch excp As Exception
-            Throw VSTLError(excp, "GetBranchListByNodalBranchCities", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetBranchListByNodalBranchCities", gModuleName, True)
         End Try
     End Function
     Public Function getBranchListForDataGeneration(ByVal bytClgType As Byte, ByVal dtClgDate As Date) As DataTable
@@ -645,7 +645,7 @@ Public Class dBranchMaster
             sSql = "select b.Code,b.Name from BranchWiseCheques bw inner join BranchMaster b on bw.BranchCode=b.code WHERE ClgType=" & bytClgType & " AND ClgDate='" & GetDateStringForSQL(dtClgDate, False) & "' AND SendToBranch=1 AND isnull(Status,0)=1 AND RecdByBranch=1"
             getBranchListForDataGeneration = OpenDataTable(sSql, "", True)
         Catch excp As Exception
-            Throw VSTLError(excp, "getBranchListForDataGeneration", gModuleName, True)
+            Throw LANVOVEXError(excp, "getBranchListForDataGeneration", gModuleName, True)
         End Try
     End Function
 
@@ -663,7 +663,7 @@ Public Class dBranchMaster
             End If
             GetBrList = OpenDataTable(sSql, TableName, True)
         Catch excp As Exception
-            Throw VSTLError(excp, "GetBrList", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetBrList", gModuleName, True)
         End Try
     End Function
 
@@ -681,7 +681,7 @@ Public Class dBranchMaster
                 GetBranchGrade = CInt(mbrCode)
             End If
         Catch excp As Exception
-            Throw VSTLError(excp, "GetBranchGrade", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetBranchGrade", gModuleName, True)
         End Try
 
     End Function
@@ -844,7 +844,7 @@ Public Class dBranchMaster
             rstemp.AcceptChanges()
             GetBranchCurrencyWiseTellerBalances = rstemp
         Catch excp As Exception
-            Throw VSTLError(excp, "GetBranchCurrencyWiseTellerBalances", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetBranchCurrencyWiseTellerBalances", gModuleName, True)
         Finally
             sSql = Nothing
         End Try
@@ -872,7 +872,7 @@ Public Class dBranchMaster
             GetBranchCurrencyWiseBalancesForGroupAccounts = OpenDataTable(sSql.ToString, TableName, True)
 
         Catch excp As Exception
-            Throw VSTLError(excp, "GetBranchCurrencyWiseBalancesForGroupAccounts", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetBranchCurrencyWiseBalancesForGroupAccounts", gModuleName, True)
         Finally
             sSql = Nothing
         End Try
@@ -881,10 +881,10 @@ Public Class dBranchMaster
     Public Function GetPresentationDate(ByVal pBranchId As Integer) As Date
         Try
             ' CDate of a null ClgPresentationDate raises an error, which is rethrown through
-            ' VSTLError.
+            ' LANVOVEXError.
             GetPresentationDate = CDate(ExecuteScalar("Select ClgPresentationDate From BranchMaster Where Code=" & pBranchId, True))
         Catch excp As Exception
-            Throw VSTLError(excp, "GetPresentationDate", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetPresentationDate", gModuleName, True)
         Finally
 
         End Try
@@ -905,7 +905,7 @@ Public Class dBranchMaster
             End If
             Exit Function
         Catch excp As Exception
-            Throw VSTLError(excp, "GetRecordForCashier", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetRecordForCashier", gModuleName, True)
         Finally
 
         End Try
@@ -926,7 +926,7 @@ Public Class dBranchMaster
             GetListByBrType = OpenDataTable(sSql, TableName, True)
 
         Catch excp As Exception
-            Throw VSTLError(excp, "GetListByBrType", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetListByBrType", gModuleName, True)
         End Try
 
     End Function
@@ -957,7 +957,7 @@ Public Class dBranchMaster
             GetClearingview = OpenDataTable(sSql.ToString, "", True)
             Exit Function
         Catch excp As Exception
-            Throw VSTLError(excp, "GetClearingview", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetClearingview", gModuleName, True)
         Finally
             sSql = Nothing
         End Try
@@ -970,7 +970,7 @@ Public Class dBranchMaster
             lngminbranch = ExecuteScalar("Select " & GetIsNullForSQL() & "(Min(Code),0) as MinBranch from BranchMaster", True)
             GetMinBranchCode = lngminbranch
         Catch excp As Exception
-            Throw VSTLError(excp, "GetMinBranchCode", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetMinBranchCode", gModuleName, True)
         End Try
     End Function
 
@@ -1006,7 +1006,7 @@ Public Class dBranchMaster
             End If
 
         Catch excp As Exception
-            Throw VSTLError(excp, "IsAccountBranchOffLine", gModuleName, True)
+            Throw LANVOVEXError(excp, "IsAccountBranchOffLine", gModuleName, True)
         Finally
             mState = Nothing
         End Try
@@ -1019,7 +1019,7 @@ Public Class dBranchMaster
             GetKeyCode = ExecuteScalar(" select " & GetIsNullForSQL() & "(KeyNo,0) as KeyNo from BranchMaster where Code = " & mBranchCode, True)
 
         Catch excp As Exception
-            Throw VSTLError(excp, "GetKeyCode", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetKeyCode", gModuleName, True)
         End Try
     End Function
 
@@ -1047,7 +1047,7 @@ Public Class dBranchMaster
             End If
 
         Catch excp As Exception
-            Throw VSTLError(excp, "GetBranchEmailID", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetBranchEmailID", gModuleName, True)
         Finally
             mBrEmailID = Nothing
         End Try
@@ -1064,7 +1064,7 @@ Public Class dBranchMaster
             GetLocalClearingAvailOrNot = sngRetval
 
         Catch excp As Exception
-            Throw VSTLError(excp, "GetLocalClearingAvailOrNot", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetLocalClearingAvailOrNot", gModuleName, True)
         End Try
 
     End Function
@@ -1074,7 +1074,7 @@ Public Class dBranchMaster
             SetMaintainanceMode = 0
 
         Catch excp As Exception
-            Throw VSTLError(excp, "SetMaintainanceMode", gModuleName, True)
+            Throw LANVOVEXError(excp, "SetMaintainanceMode", gModuleName, True)
         End Try
     End Function
 
@@ -1102,7 +1102,7 @@ Public Class dBranchMaster
             End If
 
         Catch excp As Exception
-            Throw VSTLError(excp, "GetMasCode", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetMasCode", gModuleName, True)
         Finally
             mMasCode = Nothing
         End Try
@@ -1128,7 +1128,7 @@ Public Class dBranchMaster
             GetRecordforBCCT = OpenDataTable(sSql, "", True)
 
         Catch excp As Exception
-            Throw VSTLError(excp, "GetRecordforBCCT", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetRecordforBCCT", gModuleName, True)
         End Try
 
     End Function
@@ -1151,7 +1151,7 @@ Public Class dBranchMaster
             End If
             Return True
         Catch excp As Exception
-            Throw VSTLError(excp, "updateBCCTTrnDayendvchGen", gModuleName, True)
+            Throw LANVOVEXError(excp, "updateBCCTTrnDayendvchGen", gModuleName, True)
         End Try
 
     End Function
@@ -1180,7 +1180,7 @@ Public Class dBranchMaster
             End If
 
         Catch excp As Exception
-            Throw VSTLError(excp, "GETBCTTGLACNO", gModuleName, True)
+            Throw LANVOVEXError(excp, "GETBCTTGLACNO", gModuleName, True)
         End Try
     End Function
 
@@ -1190,7 +1190,7 @@ Public Class dBranchMaster
             strname = ExecuteScalar("Select " & GetIsNullForSQL() & "(name,'') from branchmaster where code=" & branchCode, True)
             GetBranchName = strname
         Catch excp As Exception
-            Throw VSTLError(excp, "GetBranchName", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetBranchName", gModuleName, True)
         End Try
     End Function
 
@@ -1205,7 +1205,7 @@ Public Class dBranchMaster
                 GetBranchType = btype
             End If
         Catch excp As Exception
-            Throw VSTLError(excp, "GetBranchType", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetBranchType", gModuleName, True)
         End Try
     End Function
 
@@ -1220,7 +1220,7 @@ Public Class dBranchMaster
                 getHeadOfficeBranch = objbranch
             End If
         Catch excp As Exception
-            Throw VSTLError(excp, "getHeadOfficeBranch", gModuleName, True)
+            Throw LANVOVEXError(excp, "getHeadOfficeBranch", gModuleName, True)
         End Try
 
     End Function
@@ -1230,7 +1230,7 @@ Public Class dBranchMaster
             sSql = " select * from listenermaster where Auto=" & listerId
             GetFPListerData = OpenDataTable(sSql, "", True)
         Catch excp As Exception
-            Throw VSTLError(excp, "GetFPListerData", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetFPListerData", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -1260,7 +1260,7 @@ Public Class dBranchMaster
             End If
 
         Catch excp As Exception
-            Throw VSTLError(excp, "ISAllBranchDayendComplete", gModuleName, True)
+            Throw LANVOVEXError(excp, "ISAllBranchDayendComplete", gModuleName, True)
         End Try
 
     End Function
@@ -1283,7 +1283,7 @@ Public Class dBranchMaster
             End If
 
         Catch excp As Exception
-            Throw VSTLError(excp, "GetBranchCoreBankingStatus", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetBranchCoreBankingStatus", gModuleName, True)
         End Try
 
     End Function
@@ -1306,7 +1306,7 @@ Public Class dBranchMaster
             End If
 
         Catch excp As Exception
-            Throw VSTLError(excp, "GetMaxTransferBatchTrn", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetMaxTransferBatchTrn", gModuleName, True)
         End Try
 
     End Function
@@ -1325,7 +1325,7 @@ Public Class dBranchMaster
             End If
             GenDataForBranchDayend = ExecuteQuery(sqlStr, True, 180)
         Catch excp As Exception
-            Throw VSTLError(excp, "GenDataForBranchDayend", gModuleName, True)
+            Throw LANVOVEXError(excp, "GenDataForBranchDayend", gModuleName, True)
         End Try
     End Function
 

@@ -14,8 +14,8 @@ Public Class dBranchTrnLimit
             strSQL = dbHelper.GetSelectQuery(TableName) & " WHERE BranchCode = " & BranchCode & " AND UPPER(CurrencyCode)='" & CurrencyCode.Trim.ToUpper.Replace("'", "''") & "'"
             Return OpenDataTable(strSQL, TableName)
         Catch ex As Exception
-            ' Failures are rethrown through VSTLError with method and module names.
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            ' Failures are rethrown through LANVOVEXError with method and module names.
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -24,7 +24,7 @@ Public Class dBranchTrnLimit
             ' Saves the caller's edited table and returns UpdateDataTable's result unchanged.
             Return UpdateDataTable(dt)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 End Class

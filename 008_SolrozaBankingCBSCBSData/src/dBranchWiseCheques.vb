@@ -21,7 +21,7 @@ Public Class dBranchWiseCheques
 
             Return OpenDataTable(sQuery, TableName, True)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(exp, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -43,7 +43,7 @@ Public Class dBranchWiseCheques
             ' Numbering has to finish before this call so that the inserted rows carry their keys.
             Return UpdateDataTable(dt, True)
         Catch exp As Exception
-            Throw VSTLError(exp, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(exp, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -71,7 +71,7 @@ Public Class dBranchWiseCheques
             End If
             Return OpenDataTable(strQuery, TableName, True)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetListByCity_Dt_Tp", gModuleName, True)
+            Throw LANVOVEXError(exp, "GetListByCity_Dt_Tp", gModuleName, True)
         End Try
     End Function
 
@@ -98,7 +98,7 @@ Public Class dBranchWiseCheques
                 Return OpenDataTable(strQuery, TableName, True)
             End With
         Catch exp As Exception
-            Throw VSTLError(exp, "BuildRecordSetForBrWiseChqStrips", gModuleName, True)
+            Throw LANVOVEXError(exp, "BuildRecordSetForBrWiseChqStrips", gModuleName, True)
         Finally
             objBranchMaster = Nothing
             dt = Nothing
@@ -118,7 +118,7 @@ Public Class dBranchWiseCheques
             End If
             ExecuteQuery(strQuery, True, 180)
         Catch exp As Exception
-            Throw VSTLError(exp, "DeleteRecords", gModuleName, True)
+            Throw LANVOVEXError(exp, "DeleteRecords", gModuleName, True)
         End Try
     End Function
 
@@ -136,7 +136,7 @@ Public Class dBranchWiseCheques
             End If
             Return OpenDataTable(strQuery, TableName, True)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecordToMarkRecd", gModuleName, True)
+            Throw LANVOVEXError(exp, "GetRecordToMarkRecd", gModuleName, True)
         End Try
     End Function
 
@@ -154,7 +154,7 @@ Public Class dBranchWiseCheques
             End If
             Return OpenDataTable(strQuery, TableName, True)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecordToMarkRecdForServiceBranch", gModuleName, True)
+            Throw LANVOVEXError(exp, "GetRecordToMarkRecdForServiceBranch", gModuleName, True)
         End Try
     End Function
 
@@ -190,7 +190,7 @@ Public Class dBranchWiseCheques
             objChqFromBrh.MarkAsDespToBrn(pServiceBr, pCityCode, pClgDate, pClgType, pSendOpr)
             Return True
         Catch exp As Exception
-            Throw VSTLError(exp, "MarkAsDespToBrn", gModuleName, True)
+            Throw LANVOVEXError(exp, "MarkAsDespToBrn", gModuleName, True)
         Finally
             objBanks = Nothing
             objChqFromBrh = Nothing
@@ -209,7 +209,7 @@ Public Class dBranchWiseCheques
             End If
             Return OpenDataTable(strQuery, TableName, True)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecordToCheckFile_Before_DataGen", gModuleName, True)
+            Throw LANVOVEXError(exp, "GetRecordToCheckFile_Before_DataGen", gModuleName, True)
         End Try
     End Function
 
@@ -224,7 +224,7 @@ Public Class dBranchWiseCheques
             End If
             ExecuteQuery(strUpdate, True, 180)
         Catch exp As Exception
-            Throw VSTLError(exp, "MarkChequesRecdByBranchForServiceBranch", gModuleName, True)
+            Throw LANVOVEXError(exp, "MarkChequesRecdByBranchForServiceBranch", gModuleName, True)
         Finally
         End Try
     End Function
@@ -237,7 +237,7 @@ Public Class dBranchWiseCheques
             strQuery = "select Branchcode,b.Name," & GetIsNullForSQL() & "(Amount,0) as Amount," & GetIsNullForSQL() & "(NoofCheques,0) as NoofCheques from BranchWiseCheques bcw inner join branchmaster b " & " on bcw.BranchCode=b.Code where  clgauto=" & lngClgHouseId & " and bcw.SendToBranch=1 and isnull(RecdByBranch,0)=0 "
             Return OpenDataTable(strQuery, "", True)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetListToBranchRecFromServiceBranch", gModuleName, True)
+            Throw LANVOVEXError(exp, "GetListToBranchRecFromServiceBranch", gModuleName, True)
         End Try
     End Function
 
@@ -249,7 +249,7 @@ Public Class dBranchWiseCheques
             strQuery = "select Branchcode,b.Name," & GetIsNullForSQL() & "(Amount,0) as Amount," & GetIsNullForSQL() & "(NoofCheques,0) as NoofCheques from BranchWiseCheques bcw inner join branchmaster b " & " on bcw.BranchCode=b.Code where  clgauto=" & lngClgHouseId & " and bcw.SendToBranch=1 and isnull(RecdByBranch,0)=1 and bcw.citycode =" & intCityCode
             Return OpenDataTable(strQuery, "", True)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetListToBranchRecFromServiceBranch", gModuleName, True)
+            Throw LANVOVEXError(exp, "GetListToBranchRecFromServiceBranch", gModuleName, True)
         End Try
     End Function
 

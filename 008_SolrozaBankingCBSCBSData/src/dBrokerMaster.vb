@@ -25,7 +25,7 @@ Public Class dBrokerMaster
 			
 			GetRecord = OpenDataTable(SqlStr, TableName, True)
 		Catch exc As Exception
-			Throw VSTLError(exc, "GetRecord", gModuleName, True)
+			Throw LANVOVEXError(exc, "GetRecord", gModuleName, True)
 		End Try
 	End Function
 	
@@ -48,7 +48,7 @@ Public Class dBrokerMaster
 			InsertUpdateRecord = UpdateDataTable(rs, True)
 			
 		Catch exc As Exception
-			Throw VSTLError(exc, "InsertUpdateRecord", gModuleName, True)
+			Throw LANVOVEXError(exc, "InsertUpdateRecord", gModuleName, True)
 		End Try
 	End Function
 	
@@ -62,7 +62,7 @@ Public Class dBrokerMaster
 			End If
 			OpenDataTable(SqlStr, GetBrokerList, "", True)
 		Catch exc As Exception
-			VSTLError(exc, "GetBrokerList", gModuleName, True)
+			LANVOVEXError(exc, "GetBrokerList", gModuleName, True)
 		End Try
 	End Function
 End Class

@@ -20,7 +20,7 @@ Public Class dBudget
 			GetRecord = OpenDataTable(sqlStr, TableName, True)
 			
 		Catch exc As Exception
-			Throw VSTLError(exc, "GetRecord", gModuleName, True)
+			Throw LANVOVEXError(exc, "GetRecord", gModuleName, True)
 		End Try
 	End Function
 	
@@ -30,7 +30,7 @@ Public Class dBudget
 			InsertUpdateRecord = UpdateDataTable(dt, True)
 			
 		Catch exc As Exception
-			Throw VSTLError(exc, "InsertUpdateRecord", gModuleName, True)
+			Throw LANVOVEXError(exc, "InsertUpdateRecord", gModuleName, True)
 		End Try
 	End Function
 	
@@ -43,7 +43,7 @@ Public Class dBudget
 			GetList = OpenDataTable(sqlStr, TableName, True)
 			
 		Catch exc As Exception
-			Throw VSTLError(exc, "GetList", gModuleName, True)
+			Throw LANVOVEXError(exc, "GetList", gModuleName, True)
 		End Try
 	End Function
 End Class

@@ -19,7 +19,7 @@ Public Class dBudgetAppropriation
                GetRecord = OpenDataTable(sQuery, TableName, True)
 
            Catch exc As Exception
-               Throw VSTLError(exc, "GetRecord", gModuleName, True)
+               Throw LANVOVEXError(exc, "GetRecord", gModuleName, True)
            End Try
        End Function
 	
@@ -34,7 +34,7 @@ Public Class dBudgetAppropriation
 			GetRecordForBudget = OpenDataTable(sQuery, TableName, True)
 			
 		Catch exc As Exception
-			Throw VSTLError(exc, "GetRecordForBudget", gModuleName, True)
+			Throw LANVOVEXError(exc, "GetRecordForBudget", gModuleName, True)
 		End Try
 	End Function
 	
@@ -52,7 +52,7 @@ Public Class dBudgetAppropriation
 			InsertUpdateRecord = UpdateDataTable(dt, True)
 			
 		Catch exc As Exception
-			Throw VSTLError(exc, "InsertUpdateRecord", gModuleName, True)
+			Throw LANVOVEXError(exc, "InsertUpdateRecord", gModuleName, True)
 		End Try
 	End Function
 End Class

@@ -20,7 +20,7 @@ Public Class dBudgetData
 			GetRecord = OpenDataTable(sqlStr, TableName, True)
 			
 		Catch exc As Exception
-			Throw VSTLError(exc, "GetRecord", gModuleName, True)
+			Throw LANVOVEXError(exc, "GetRecord", gModuleName, True)
 		End Try
 	End Function
 	
@@ -30,7 +30,7 @@ Public Class dBudgetData
 			InsertUpdateRecord = UpdateDataTable(dt, True)
 			
 		Catch exc As Exception
-			Throw VSTLError(exc, "InsertUpdateRecord", gModuleName, True)
+			Throw LANVOVEXError(exc, "InsertUpdateRecord", gModuleName, True)
 		End Try
 	End Function
 	
@@ -42,7 +42,7 @@ Public Class dBudgetData
 			GetList = OpenDataTable(sqlStr, TableName, True)
 			
 		Catch exc As Exception
-			Throw VSTLError(exc, "GetList", gModuleName, True)
+			Throw LANVOVEXError(exc, "GetList", gModuleName, True)
 		End Try
 	End Function
 End Class

@@ -23,7 +23,7 @@ Public Class dBulletInBoard
             End If
             Return OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -42,7 +42,7 @@ Public Class dBulletInBoard
             Next
             Return UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -68,7 +68,7 @@ Public Class dBulletInBoard
 
             Return OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCommonMessages", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCommonMessages", gModuleName, True)
         End Try
     End Function
 
@@ -95,7 +95,7 @@ Public Class dBulletInBoard
             End If
             Return OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPrivateMessages", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetPrivateMessages", gModuleName, True)
         End Try
     End Function
 
@@ -117,7 +117,7 @@ Public Class dBulletInBoard
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "getNextAuto", gModuleName, True)
+            Throw LANVOVEXError(ex, "getNextAuto", gModuleName, True)
         End Try
     End Function
 End Class

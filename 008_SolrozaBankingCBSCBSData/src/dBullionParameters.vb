@@ -23,20 +23,20 @@ Public Class dBullionParameters
             Return dt
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef dt As DataTable) As Boolean
         Dim blnRetValue As Boolean = False
         Try
 
-            ' Passes on UpdateDataTable's result. Failures are wrapped by VSTLError under this
+            ' Passes on UpdateDataTable's result. Failures are wrapped by LANVOVEXError under this
             ' method's name.
             blnRetValue = UpdateDataTable(dt, True)
             Return blnRetValue
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 End Class

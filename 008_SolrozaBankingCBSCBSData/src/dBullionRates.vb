@@ -26,7 +26,7 @@ Public Class dBullionRates
             Return dt
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef dt As DataTable) As Boolean
@@ -37,7 +37,7 @@ Public Class dBullionRates
             Return blnRetValue
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     ''########################################################
@@ -52,7 +52,7 @@ Public Class dBullionRates
             Return dt
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -90,7 +90,7 @@ Public Class dBullionRates
             Return dt
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForSec", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordForSec", gModuleName, True)
         End Try
     End Function
     Public Function GetBullionCategoryList(ByVal pBullionType As Short) As DataTable
@@ -101,7 +101,7 @@ Public Class dBullionRates
             dt = OpenDataTable(sSql, "BullionCategories", True)
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBullionCategoryList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetBullionCategoryList", gModuleName, True)
         End Try
     End Function
     Public Function GetRecordListForDayBegin() As DataTable
@@ -114,7 +114,7 @@ Public Class dBullionRates
             dt = OpenDataTable(sSql, TableName, True)
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordListForDayBegin", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordListForDayBegin", gModuleName, True)
         End Try
     End Function
 End Class

@@ -23,7 +23,7 @@ Public Class dBullionStocks
             Return dt
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef dt As DataTable) As Boolean
@@ -34,7 +34,7 @@ Public Class dBullionStocks
             Return blnRetValue
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     '########################################################
@@ -49,7 +49,7 @@ Public Class dBullionStocks
             Return dt
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     Public Function IsBullionStockExists(ByVal pBullionType As Short) As Boolean
@@ -66,7 +66,7 @@ Public Class dBullionStocks
             End If
             Return blnRetValue
         Catch ex As Exception
-            Throw VSTLError(ex, "IsBullionStockExists", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsBullionStockExists", gModuleName, True)
         End Try
     End Function
 End Class

@@ -19,7 +19,7 @@ Public Class dBullionTrans
             End If
             Return OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -38,7 +38,7 @@ Public Class dBullionTrans
             Next
             Return UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -55,7 +55,7 @@ Public Class dBullionTrans
                                  "(Authorised,0) in (0,1) then Quantity * -1 end) From BullionTrans where DPID = '" & Replace(pDPID, "'", "''") & _
                                   "' and ClientId = " & pClientId & " and Type = " & pType & " ", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 End Class

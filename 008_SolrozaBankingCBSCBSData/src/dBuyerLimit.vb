@@ -22,7 +22,7 @@ Public Class dBuyerLimit
             End If
             Return OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef dt As DataTable) As Boolean
@@ -31,7 +31,7 @@ Public Class dBuyerLimit
             Return UpdateDataTable(dt, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     Public Function GetUnAuthorisedList(ByVal lngBranchId As Integer, Optional ByVal pSpr As Integer = 0) As DataTable
@@ -74,7 +74,7 @@ Public Class dBuyerLimit
             dtRateList = OpenDataTable(sqlstr, TableName, True)
             Return dtRateList
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedList", gModuleName, True)
         End Try
     End Function
     Public Function GetList(ByRef intListOpt As EnumClass.myListOptions) As DataTable
@@ -92,7 +92,7 @@ Public Class dBuyerLimit
             dt = OpenDataTable(ssql, TableName, True)
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 
@@ -105,7 +105,7 @@ Public Class dBuyerLimit
             pLimitno = pLimitno + 1
             Return pLimitno
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -119,7 +119,7 @@ Public Class dBuyerLimit
             dt = OpenDataTable(ssql, "", True)
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcLimitList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAcLimitList", gModuleName, True)
         End Try
 
     End Function
@@ -133,7 +133,7 @@ Public Class dBuyerLimit
             If limitNo > 0 Then Return True Else Return False
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ValidateLcDetails", gModuleName, True)
+            Throw LANVOVEXError(ex, "ValidateLcDetails", gModuleName, True)
         End Try
     End Function
     Public Function UpdateBuyerLimit(ByVal branchCode As Integer, ByVal acno As Long, ByVal buyerCode As Short, ByVal limitNo As Short, ByVal sanctionAmt As Decimal) As Boolean
@@ -145,7 +145,7 @@ Public Class dBuyerLimit
             ssql = "update BuyerLimit set unusedlimit= case lctype when 1 then isnull(lcamount,0)-(isnull(unusedlimit,0)+" & sanctionAmt & ")  when 2 then 0 end where Branchcode = " & branchCode & " AND Acno = " & acno & " and BuyerCode = " & buyerCode & " and limitno=" & limitNo
             Return ExecuteQuery(ssql, True, 180)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateBuyerLimit", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateBuyerLimit", gModuleName, True)
         End Try
     End Function
 End Class

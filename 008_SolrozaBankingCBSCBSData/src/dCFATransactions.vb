@@ -32,8 +32,8 @@ Public Class dCFATransactions
             End If
             Return OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            ' Errors are wrapped by VSTLError with the method name and gModuleName and rethrown.
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            ' Errors are wrapped by LANVOVEXError with the method name and gModuleName and rethrown.
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -61,7 +61,7 @@ Public Class dCFATransactions
             Next
             Return UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -90,7 +90,7 @@ Public Class dCFATransactions
             End If
             dtAcMast = OpenDataTable(mstrSelQry, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcNoListByCustNoAndAcType", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAcNoListByCustNoAndAcType", gModuleName, True)
         End Try
         Return dtAcMast
     End Function
@@ -99,7 +99,7 @@ Public Class dCFATransactions
             Dim objData As New dCFATransactions
             ExecuteSQl = ExecuteQuery(mstrSql, True, 180)
         Catch ex As Exception
-            Throw VSTLError(ex, "ExecuteSQl", gModuleName, True)
+            Throw LANVOVEXError(ex, "ExecuteSQl", gModuleName, True)
         End Try
     End Function
 
@@ -124,7 +124,7 @@ Public Class dCFATransactions
 
             dt = OpenDataTable(mStrQry, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCFARePaymentList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCFARePaymentList", gModuleName, True)
         End Try
         Return dt
     End Function
@@ -147,7 +147,7 @@ Public Class dCFATransactions
 
             dt = OpenDataTable(mStrQry, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCFARePaymentList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCFARePaymentList", gModuleName, True)
         End Try
         Return dt
     End Function
@@ -179,7 +179,7 @@ Public Class dCFATransactions
 
             dt = OpenDataTable(mStrQry, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTDBatchNumberList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetTDBatchNumberList", gModuleName, True)
         End Try
         Return dt
     End Function
@@ -196,7 +196,7 @@ Public Class dCFATransactions
                 Return ""
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOldAcNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetOldAcNo", gModuleName, True)
         Finally
             dtTemp = Nothing
         End Try
@@ -237,7 +237,7 @@ Public Class dCFATransactions
                 mIsError = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertAccountMappingRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertAccountMappingRecord", gModuleName, True)
         Finally
             If Not dtTemp Is Nothing Then
                 ' Clears and releases the lookup table whether or not the insert ran or failed.
@@ -265,7 +265,7 @@ Public Class dCFATransactions
             ExecuteQuery("Insert Into accountmapping (Acno,OldAcno) Values (" & pAcNo & ",'" & If(pOldAcNo, "").Replace("'", "''") & "')", True, 180)
             mIsError = True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateOldAcNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateOldAcNo", gModuleName, True)
         End Try
         ' Always True here; any failure is rethrown instead.
         Return mIsError

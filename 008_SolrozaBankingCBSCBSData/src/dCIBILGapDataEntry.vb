@@ -22,7 +22,7 @@ Public Class dCIBILGapDataEntry
 
             Return OpenDataTable(qurstring, TableName)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetRecord", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -47,7 +47,7 @@ Public Class dCIBILGapDataEntry
 
             Return UpdateDataTable(dt)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -59,7 +59,7 @@ Public Class dCIBILGapDataEntry
             Return OpenDataTable(qurstring, TableName)
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetList", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 
@@ -77,7 +77,7 @@ Public Class dCIBILGapDataEntry
                         & " where c.status=0 and c.authorised=0 and c.branchcode=" & branchCode & " and c.operatorid <> " & operatorId
             Return OpenDataTable(qurstring)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetListForAuthorisation", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetListForAuthorisation", gModuleName)
         End Try
     End Function
 

@@ -20,7 +20,7 @@ Public Class dClientFollowUpMst
             Return OpenDataTable(sSql, tablename, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
 
     End Function
@@ -42,7 +42,7 @@ Public Class dClientFollowUpMst
             InsertUpdateRecord = UpdateDataTable(rs, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
 
     End Function
@@ -60,7 +60,7 @@ Public Class dClientFollowUpMst
             Return CInt(rs.Rows(0)("Auto"))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAutoNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAutoNo", gModuleName, True)
         End Try
 
     End Function
@@ -72,7 +72,7 @@ Public Class dClientFollowUpMst
             sSql = dbHelper.GetSelectQuery(tablename)
             Return OpenDataTable(sSql, tablename, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 

@@ -22,7 +22,7 @@ Public Class dCMSCollectionTrans
 
             rs = OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
 
         Return rs
@@ -42,7 +42,7 @@ Public Class dCMSCollectionTrans
 
             rs = OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
 
         Return rs
@@ -61,7 +61,7 @@ Public Class dCMSCollectionTrans
 
             rs = OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNameList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNameList", gModuleName, True)
         End Try
 
         Return rs
@@ -90,7 +90,7 @@ Public Class dCMSCollectionTrans
             okay = UpdateDataTable(dt, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
 
         Return okay
@@ -111,7 +111,7 @@ Public Class dCMSCollectionTrans
 
             okay = True
         Catch ex As Exception
-            Throw VSTLError(ex, "Delete", gModuleName, True)
+            Throw LANVOVEXError(ex, "Delete", gModuleName, True)
         End Try
 
         Return okay
@@ -168,7 +168,7 @@ Public Class dCMSCollectionTrans
             Return CBool(UpdateStatusForBatch(pBatchID, pTrnType, CInt(iCBSEnums.CollTrnStatus.Postive)))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PassRejectBatch", gModuleName, True)
+            Throw LANVOVEXError(ex, "PassRejectBatch", gModuleName, True)
         End Try
 
     End Function
@@ -202,7 +202,7 @@ Public Class dCMSCollectionTrans
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTotalVouchersAndTotalAmount", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetTotalVouchersAndTotalAmount", gModuleName, True)
         End Try
 
     End Function
@@ -234,7 +234,7 @@ Public Class dCMSCollectionTrans
 
             okay = True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateStatusForBatch", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateStatusForBatch", gModuleName, True)
         End Try
 
         Return okay
@@ -276,7 +276,7 @@ Public Class dCMSCollectionTrans
             rs = OpenDataTable(sSql, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedEntryList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedEntryList", gModuleName, True)
         End Try
 
         GetUnAuthorisedEntryList = rs
@@ -303,7 +303,7 @@ Public Class dCMSCollectionTrans
 
             okay = True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateUserID", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateUserID", gModuleName, True)
         End Try
 
         Return okay

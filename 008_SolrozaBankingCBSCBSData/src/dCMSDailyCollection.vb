@@ -19,7 +19,7 @@ Public Class dCMSDailyCollection
 
             rs = OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
 
         Return rs
@@ -46,7 +46,7 @@ Public Class dCMSDailyCollection
             Next
             okay = UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
 
         Return okay
@@ -71,7 +71,7 @@ Public Class dCMSDailyCollection
 
             rs = OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthoEntryList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUnAuthoEntryList", gModuleName, True)
         End Try
 
         Return rs

@@ -25,14 +25,14 @@ Public Class dCMSPickupPointMst
             End If
             Return OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef rs As System.Data.DataTable) As Boolean
         Try
             Return UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -47,7 +47,7 @@ Public Class dCMSPickupPointMst
             rs = OpenDataTable(sSql, TableName, True)
             Return Val(rs.Rows(0).Item("Code"))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAutoNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAutoNo", gModuleName, True)
         End Try
     End Function
 
@@ -56,7 +56,7 @@ Public Class dCMSPickupPointMst
             Dim sSql As String = dbHelper.GetSelectQuery(TableName) & " where " & GetIsNullForSQL() & "(status,0) = 0  "
             Return OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 
@@ -68,7 +68,7 @@ Public Class dCMSPickupPointMst
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "DeleteRecord", gModuleName, True)
         End Try
     End Function
 
@@ -88,7 +88,7 @@ Public Class dCMSPickupPointMst
         Try
             rsBnk = objBranch.GetRecord(pBranchCode, Nothing)
             ' Expects the branch to exist. With no branch row, Rows(0) throws and the error is
-            ' rethrown through VSTLError.
+            ' rethrown through LANVOVEXError.
             If Not IsDBNull(rsBnk.Rows(0).Item("UserDeptWiseAutho")) Then
                 If rsBnk.Rows(0).Item("UserDeptWiseAutho") = iCBSEnums.UserDeptWiseAutho.UsedFor Then
                     dUsers = ExecuteScalar("select " & GetIsNullForSQL() & "(userdeptcode,0) from users where code=" & pSpr, True)
@@ -110,7 +110,7 @@ Public Class dCMSPickupPointMst
 
             rs = OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListAuthorised", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListAuthorised", gModuleName, True)
         End Try
         GetListAuthorised = rs
     End Function

@@ -19,7 +19,7 @@ Public Class dCPCSBills
             dtRecord = OpenDataTable(strSQL, TableName, True)
 
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(exp, "GetRecord", gModuleName, True)
         End Try
         Return dtRecord
     End Function
@@ -45,7 +45,7 @@ Public Class dCPCSBills
             ' the assigned numbers.
             lRetVal = UpdateDataTable(dt, True)
         Catch exp As Exception
-            Throw VSTLError(exp, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(exp, "InsertUpdateRecord", gModuleName, True)
         End Try
         Return lRetVal
     End Function
@@ -60,7 +60,7 @@ Public Class dCPCSBills
             strSQL &= " FROM CPCSBills a INNER JOIN Accounts b ON a.CPCSAcNo=b.AcNo LEFT OUTER JOIN Users c ON a.EntryOpr=c.Code WHERE a.Status=0 AND a.Authorised=0 AND a.BranchCode=" & pBranchCode
             dtUnAuthoRecords = OpenDataTable(strSQL, TableName, True)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetUnAuthoEntryList", gModuleName, True)
+            Throw LANVOVEXError(exp, "GetUnAuthoEntryList", gModuleName, True)
         End Try
         Return dtUnAuthoRecords
     End Function
@@ -71,7 +71,7 @@ Public Class dCPCSBills
                                    " WHERE Status=0 AND Authorised=1 AND CPCSAcNo=" & CPCSAcNo & " ORDER BY ChequeNo"
             dtUnAuthoRecords = OpenDataTable(strSQL, TableName, True)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetBillsForPayment", gModuleName, True)
+            Throw LANVOVEXError(exp, "GetBillsForPayment", gModuleName, True)
         End Try
         Return dtUnAuthoRecords
     End Function
@@ -82,7 +82,7 @@ Public Class dCPCSBills
                                    " WHERE Status=1 AND Authorised=1 AND CPCSAcNo=" & CPCSAcNo & " ORDER BY ChequeNo"
             dtUnAuthoRecords = OpenDataTable(strSQL, TableName, True)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetBillsForReceive", gModuleName, True)
+            Throw LANVOVEXError(exp, "GetBillsForReceive", gModuleName, True)
         End Try
         Return dtUnAuthoRecords
     End Function
@@ -93,7 +93,7 @@ Public Class dCPCSBills
                                    " WHERE Status=0 AND Authorised=1 AND CPCSAcNo=" & CPCSAcNo & " AND ChequeNo=" & ChequeNo & " ORDER BY ChequeNo"
             dtRecord = OpenDataTable(strSQL, TableName, True)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecordForPayment", gModuleName, True)
+            Throw LANVOVEXError(exp, "GetRecordForPayment", gModuleName, True)
         End Try
         Return dtRecord
     End Function

@@ -11,12 +11,12 @@ Public Class dCPCSParameters
         Dim dtRecord As DataTable = Nothing
         Try
             ' The currency is trimmed and matched without regard to case, and single quotes are
-            ' doubled. A Nothing currency fails here and is rethrown through VSTLError.
+            ' doubled. A Nothing currency fails here and is rethrown through LANVOVEXError.
             Dim strSQL As String = dbHelper.GetSelectQuery(TableName) & " WHERE AcType=" & pAcType & " AND UPPER(CurrencyCode)='" & pCurrencyCode.Trim.ToUpper.Replace("'", "''") & "' AND " & _
                     GetIsNullForSQL() & "(Status,0) <> 9"
             dtRecord = OpenDataTable(strSQL, TableName, True)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(exp, "GetRecord", gModuleName, True)
         End Try
         Return dtRecord
 
@@ -28,7 +28,7 @@ Public Class dCPCSParameters
                     GetIsNullForSQL() & "(Status,0) <> 9 ORDER BY AcType,CurrencyCode"
             dtList = OpenDataTable(strSQL, TableName, True)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetList", gModuleName, True)
+            Throw LANVOVEXError(exp, "GetList", gModuleName, True)
         End Try
         Return dtList
     End Function
@@ -40,7 +40,7 @@ Public Class dCPCSParameters
             ' Rows are saved as given, and no key is assigned here.
             lRetVal = UpdateDataTable(dt, True)
         Catch exp As Exception
-            Throw VSTLError(exp, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(exp, "InsertUpdateRecord", gModuleName, True)
         End Try
         Return lRetVal
     End Function

@@ -18,7 +18,7 @@ Public Class dCTSDetails
             Dim strSql As String = dbHelper.GetSelectQuery(TableName) & " where Auto= " & pAutoNo
             Return MyBase.OpenDataTable(strSql, TableName, True)
         Catch vError As Exception
-            Throw basGen.VSTLError(vError, "GetRecordByAuto", gModuleName, True)
+            Throw basGen.LANVOVEXError(vError, "GetRecordByAuto", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -38,7 +38,7 @@ Public Class dCTSDetails
             Next
             Return MyBase.UpdateDataTable(dt, True)
         Catch vError As Exception
-            Throw basGen.VSTLError(vError, "InsertUpdateRecord", gModuleName, True)
+            Throw basGen.LANVOVEXError(vError, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -51,7 +51,7 @@ Public Class dCTSDetails
             Return Me.ExecuteQuery("update clearingtransactions set ctsauto =" & ctsAuto & " where Auto=" & clearingAuto & " and TrnDate='" & GetDateStringForSQL(CDate(trnDate), False) & "' and BranchCode=" & branchcode & "", True, 180) <> 0
 
         Catch vError As Exception
-            Throw basGen.VSTLError(vError, "UpdateCTSAuto", gModuleName, True)
+            Throw basGen.LANVOVEXError(vError, "UpdateCTSAuto", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -72,7 +72,7 @@ Public Class dCTSDetails
             Return Me.ExecuteQuery(sql, True, 180) <> 0
 
         Catch vError As Exception
-            Throw basGen.VSTLError(vError, "UpdateMulipleChequeCTSAuto", gModuleName, True)
+            Throw basGen.LANVOVEXError(vError, "UpdateMulipleChequeCTSAuto", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -91,7 +91,7 @@ Public Class dCTSDetails
             Return Me.ExecuteScalar(sql, True)
 
         Catch vError As Exception
-            Throw basGen.VSTLError(vError, "CheckImageUploadPending", gModuleName, True)
+            Throw basGen.LANVOVEXError(vError, "CheckImageUploadPending", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -105,7 +105,7 @@ Public Class dCTSDetails
             Return Me.ExecuteScalar(sql, True)
 
         Catch vError As Exception
-            Throw basGen.VSTLError(vError, "CheckImageUploadPending", gModuleName, True)
+            Throw basGen.LANVOVEXError(vError, "CheckImageUploadPending", gModuleName, True)
         End Try
     End Function
 
@@ -133,7 +133,7 @@ Public Class dCTSDetails
                 End If
             End If
         Catch vError As Exception
-            Throw basGen.VSTLError(vError, "IsDuplicateImage", gModuleName, True)
+            Throw basGen.LANVOVEXError(vError, "IsDuplicateImage", gModuleName, True)
         End Try
     End Function
     Public Function GetRecordBySlipBooingAuto(ByVal slipBookigAuto As Integer, ByVal SlipBookingBatchAuto As Integer) As DataTable
@@ -141,7 +141,7 @@ Public Class dCTSDetails
             Dim strSql As String = dbHelper.GetSelectQuery(TableName) & " where slipBookingAuto= " & slipBookigAuto & " and SlipBookingBatchAuto=" & SlipBookingBatchAuto
             Return MyBase.OpenDataTable(strSql, TableName, True)
         Catch vError As Exception
-            Throw basGen.VSTLError(vError, "GetRecordBySlipBooingAuto", gModuleName, True)
+            Throw basGen.LANVOVEXError(vError, "GetRecordBySlipBooingAuto", gModuleName, True)
         End Try
     End Function
 #End Region

@@ -30,7 +30,7 @@ Public Class dCashDepoScrollMst
             End If
             Return OpenDataTable(qurstring, TableName)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetRecord", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
 
     End Function
@@ -64,7 +64,7 @@ Public Class dCashDepoScrollMst
             Next
             Return UpdateDataTable(rs)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -85,7 +85,7 @@ Public Class dCashDepoScrollMst
             ' Returns True whether or not a row matched the scroll number, date and branch.
             Return True
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "MarkAsPaid", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "MarkAsPaid", gModuleName)
         End Try
     End Function
 
@@ -105,7 +105,7 @@ Public Class dCashDepoScrollMst
                 Return answerValue + 1
             End If
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetNextScrollNo", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetNextScrollNo", gModuleName)
         End Try
     End Function
 
@@ -126,7 +126,7 @@ Public Class dCashDepoScrollMst
 
             Return OpenDataTable(qurstring)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetListForCashierEntry", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetListForCashierEntry", gModuleName)
         End Try
     End Function
 
@@ -175,7 +175,7 @@ Public Class dCashDepoScrollMst
             End If
             Return OpenDataTable(qurstring.ToString)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetListForSMSRequests", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetListForSMSRequests", gModuleName)
         End Try
     End Function
 
@@ -207,7 +207,7 @@ Public Class dCashDepoScrollMst
             ExecuteQuery(qurstring.ToString)
             Return True
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "UpdateReconciliationData", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "UpdateReconciliationData", gModuleName)
         End Try
     End Function
 End Class

@@ -40,7 +40,7 @@ Public Class dCashInTransitParameter
 
             Return OpenDataTable(tSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     '-----------------------------------------------------------------------------------------------------------------
@@ -62,7 +62,7 @@ Public Class dCashInTransitParameter
             End If
             Return UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     '---------------------------------------------------------------------------------------------------------------
@@ -72,7 +72,7 @@ Public Class dCashInTransitParameter
                 & SqlText(pCurrencyCode.Trim().ToUpper()) & "'"
             Return ExecuteScalar(tSql, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTransactionLimit", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetTransactionLimit", gModuleName, True)
         End Try
     End Function
     '----------------------------------------------------------------------------------------------------------------
@@ -82,7 +82,7 @@ Public Class dCashInTransitParameter
                 & SqlText(pCurrencyCode.Trim().ToUpper()) & "'"
             Return ExecuteScalar(tSql, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetInsuranceLimit", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetInsuranceLimit", gModuleName, True)
         End Try
     End Function
     '----------------------------------------------------------------------------------------------------------------
@@ -95,7 +95,7 @@ Public Class dCashInTransitParameter
                 & GetDateStringForSQL(tDate, False) & "' and UPPER(CurrencyCode)='" & SqlText(pCurrencyCode.Trim().ToUpper()) & "'"
             Return ExecuteScalar(tSql, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTotalCashTransitForDate", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetTotalCashTransitForDate", gModuleName, True)
         End Try
     End Function
     '---------------------------------------------------------------------------------------------------------------

@@ -106,9 +106,9 @@ Partial Public Class dCashTransfer
             ' after this method returns.
             GetCBSBRC = OpenDataTable(strSQL, "", True)
         Catch ex As Exception
-            ' Any failure, including one from the database, is rethrown through VSTLError with the
+            ' Any failure, including one from the database, is rethrown through LANVOVEXError with the
             ' method and module names.
-            Throw VSTLError(ex, "GetCBSBRC", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCBSBRC", gModuleName, True)
         Finally
         End Try
     End Function
@@ -359,7 +359,7 @@ Partial Public Class dCashTransfer
             End If
             GetCBSACC = OpenDataTable(strSQL, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCBSACC", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCBSACC", gModuleName, True)
         Finally
 
         End Try

@@ -3,7 +3,7 @@ Imports System.Transactions
 Imports System.Configuration
 
 Imports Solroza.Banking.CBS.CBSData.clsCommon
-Imports Solroza.Banking.CBS.CBSData.clsCommon.basGen
+Imports Solroza.Banking.CBS.CBSData.basGen
 
 Imports Solroza.Banking.CBS.Enums
 
@@ -575,9 +575,9 @@ Partial Public Class dCashTransfer
 
             Exit Function
         Catch ex As Exception
-            ' Any failure is rethrown through VSTLError with this function's name, including a
+            ' Any failure is rethrown through LANVOVEXError with this function's name, including a
             ' pDate that CDate cannot convert.
-            Throw VSTLError(ex, "GetCBSINP", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCBSINP", gModuleName, True)
         End Try
 
     End Function

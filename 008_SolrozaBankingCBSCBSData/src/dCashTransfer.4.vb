@@ -331,8 +331,8 @@ Partial Public Class dCashTransfer
             Return OpenDataTable(strSQL, "", True)
 
         Catch ex As Exception
-            ' Any failure is rethrown through VSTLError, tagged with the method and module names.
-            Throw VSTLError(ex, "GetCBSLPE", gModuleName, True)
+            ' Any failure is rethrown through LANVOVEXError, tagged with the method and module names.
+            Throw LANVOVEXError(ex, "GetCBSLPE", gModuleName, True)
         Finally
         End Try
     End Function
@@ -343,7 +343,7 @@ Partial Public Class dCashTransfer
     ''' report tables. The placeholder number in positions 4-11 is replaced by the row number.
     ''' </summary>
     Public Function GetCBSCBA(ByVal pDate As Object, ByVal pRepTyp As String, ByVal pRep As String, ByVal pOpr As String, Optional ByRef dtCSV As DataTable = Nothing) As DataTable
-        ' This is created before the Try, so a failure here is not wrapped by VSTLError. Its
+        ' This is created before the Try, so a failure here is not wrapped by LANVOVEXError. Its
         ' ClientName1 supplies the bank name only on SQL Server.
         Dim objHeader As Solroza.General.NewHeader = New Solroza.General.NewHeader(Solroza.General.NewHeader.Products.CBS, AppDomain.CurrentDomain.BaseDirectory)
         Try
@@ -456,7 +456,7 @@ Partial Public Class dCashTransfer
             End If
             Return OpenDataTable(strSQL, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCBSCBA", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCBSCBA", gModuleName, True)
         Finally
             ' CBSCBA is dropped whether the read succeeds or the build fails, unlike CBSLPE, which
             ' is kept.

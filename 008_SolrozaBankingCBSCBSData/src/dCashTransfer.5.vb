@@ -414,7 +414,7 @@ Partial Public Class dCashTransfer : Inherits clsCommon
         Catch ex As Exception
             ' Errors are wrapped with the method and module name and rethrown, so tbl is returned
             ' only after a complete run.
-            Throw VSTLError(ex, "GetCBSTRNNew", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCBSTRNNew", gModuleName, True)
         Finally
             ' The view and tmptable are removed on success and on failure. The nested calls do the
             ' same, so each builds its own copies.

@@ -298,7 +298,7 @@ Partial Public Class dCashTransfer
             Return OpenDataTable(sSql, "", True)
 
         Catch Err As Exception
-            Throw VSTLError(Err, "GetCBSLPENEW", gModuleName, True)
+            Throw LANVOVEXError(Err, "GetCBSLPENEW", gModuleName, True)
         Finally
 
         End Try
@@ -316,7 +316,7 @@ Partial Public Class dCashTransfer
         ' ARFINP and ARFLPE, so those tables must exist and be filled when this runs.
         Dim pFile As String
         Dim ClientName As String
-        ' This is created outside the Try, so a failure here is not wrapped by VSTLError and the
+        ' This is created outside the Try, so a failure here is not wrapped by LANVOVEXError and the
         ' Finally drop does not run. It is created on Oracle too, though only the SQL Server
         ' branch reads ClientName.
         Dim newhdr As New Solroza.General.NewHeader(Solroza.General.NewHeader.Products.Banking, AppDomain.CurrentDomain.BaseDirectory)
@@ -442,7 +442,7 @@ Partial Public Class dCashTransfer
             Return OpenDataTable(sSql, "", True)
 
         Catch Err As Exception
-            Throw VSTLError(Err, "GetCBSCBANEW", gModuleName, True)
+            Throw LANVOVEXError(Err, "GetCBSCBANEW", gModuleName, True)
         Finally
             ' Drops the table TempTable names at this moment, on success and on error alike.
             If TempTable <> "" Then DropTableExist(TempTable, True)

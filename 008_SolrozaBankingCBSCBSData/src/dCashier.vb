@@ -24,7 +24,7 @@ Public Class dCashier
 
             Return OpenDataTable(qurstring, TableName)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetRecordByCurrCode", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetRecordByCurrCode", gModuleName)
         End Try
     End Function
 
@@ -35,7 +35,7 @@ Public Class dCashier
             Return UpdateDataTable(dt)
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
 
     End Function
@@ -66,7 +66,7 @@ Public Class dCashier
                 Return 0
             End If
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetCashierTotalForBr", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetCashierTotalForBr", gModuleName)
         Finally
             strSQL = Nothing
         End Try
@@ -94,7 +94,7 @@ Public Class dCashier
             End If
             Return OpenDataTable(strSQL, TableName)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetBalanceForAll", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetBalanceForAll", gModuleName)
         End Try
     End Function
 
@@ -113,7 +113,7 @@ Public Class dCashier
             End If
             Return OpenDataTable(qurstring, TableName)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetCashierNoList", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetCashierNoList", gModuleName)
         End Try
     End Function
 
@@ -136,7 +136,7 @@ Public Class dCashier
                 End If
             End If
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetInitHeadCashierCode", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetInitHeadCashierCode", gModuleName)
         Finally
             sqlDT = Nothing
         End Try
@@ -160,7 +160,7 @@ Public Class dCashier
                 End If
             End If
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "IsHeadCashierExists", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "IsHeadCashierExists", gModuleName)
         End Try
     End Function
 
@@ -179,7 +179,7 @@ Public Class dCashier
 
             Return OpenDataTable(qurstring, TableName)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetListByCurruency", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetListByCurruency", gModuleName)
         End Try
     End Function
 
@@ -208,7 +208,7 @@ Public Class dCashier
             sqlDT = OpenDataTable(qurstring.ToString, TableName)
             Return sqlDT
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetDenominationListForCurrencyBranch", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetDenominationListForCurrencyBranch", gModuleName)
         Finally
             qurstring = Nothing
         End Try

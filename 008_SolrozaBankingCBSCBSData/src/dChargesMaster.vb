@@ -26,7 +26,7 @@ Public Class dChargesMaster
             End If
             GetRecord = OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -34,7 +34,7 @@ Public Class dChargesMaster
         Try
             Return UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -52,7 +52,7 @@ Public Class dChargesMaster
             End If
             GetList = OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
     Public Function AutoNo() As Integer
@@ -65,7 +65,7 @@ Public Class dChargesMaster
             dt = OpenDataTable(sQuery, TableName, True)
             AutoNo = CInt(Val(dt.Rows(0).Item(0)))
         Catch ex As Exception
-            Throw VSTLError(ex, "AutoNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "AutoNo", gModuleName, True)
         End Try
     End Function
     Public Function GetUnAuthorisedList() As DataTable
@@ -75,7 +75,7 @@ Public Class dChargesMaster
             sQuery = dbHelper.GetSelectQuery(TableName) & " where (status is null or status= 0)"
             Return OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedList", gModuleName, True)
         End Try
     End Function
 
@@ -89,7 +89,7 @@ Public Class dChargesMaster
                      "    and GroupCode = " & pGroupId
             Return OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForGroup", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForGroup", gModuleName, True)
         End Try
     End Function
 End Class

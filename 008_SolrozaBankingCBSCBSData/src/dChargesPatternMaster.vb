@@ -22,7 +22,7 @@ Public Class dChargesPatternMaster
         Try
             Return OpenDataTable(dbHelper.GetSelectQuery(TableName) & " WHERE Code = " & pAuto, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -30,7 +30,7 @@ Public Class dChargesPatternMaster
         Try
             Return UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -39,7 +39,7 @@ Public Class dChargesPatternMaster
             ' Rows are ordered by Code so that lists come back in a stable order.
             Return OpenDataTable(dbHelper.GetSelectQuery(TableName) & " ORDER BY Code", TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 

@@ -33,7 +33,7 @@ Public Class dChargesSubPattern
             End If
             GetRecord = OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     Public Function IsValidPattern(ByRef pPatternNo As String, Optional ByRef sQuery As String = "") As Boolean
@@ -46,7 +46,7 @@ Public Class dChargesSubPattern
             If dt.Rows.Count = 0 Then Exit Try
             IsValidPattern = True
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidPattern", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsValidPattern", gModuleName, True)
         End Try
 
     End Function
@@ -67,7 +67,7 @@ Public Class dChargesSubPattern
 
             InsertUpdateRecord = UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -76,7 +76,7 @@ Public Class dChargesSubPattern
             Dim sSql As String = " Select distinct patternno from ChargesSubPattern  "
             Return (OpenDataTable(sSql, TableName, True))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForPatternNos", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForPatternNos", gModuleName, True)
         End Try
     End Function
 
@@ -87,7 +87,7 @@ Public Class dChargesSubPattern
             Dim sSql As String = " select distinct c.PatternNo,cm.Description  from chargessubpattern c ,chargesmaster cm where c.PatternNo = cm.ChargesNo "
             Return (OpenDataTable(sSql, TableName, True))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForPatternNosDesc", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForPatternNosDesc", gModuleName, True)
         End Try
     End Function
 
@@ -98,7 +98,7 @@ Public Class dChargesSubPattern
             Return (OpenDataTable(sSql, TableName, True))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSubPatListForPatternNos", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetSubPatListForPatternNos", gModuleName, True)
         End Try
 
     End Function
@@ -110,7 +110,7 @@ Public Class dChargesSubPattern
             Return (OpenDataTable(sSql, TableName, True))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDATAForPatternNos", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetDATAForPatternNos", gModuleName, True)
         End Try
 
     End Function
@@ -121,7 +121,7 @@ Public Class dChargesSubPattern
             sQuery = dbHelper.GetSelectQuery(TableName) & " where (status is null or status = 0)"
             Return OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedList", gModuleName, True)
         End Try
     End Function
     Public Function GetSubPatternListForAcMst(ByVal pBrGrade As Integer, ByVal pChgGrp As Byte) As DataTable
@@ -137,7 +137,7 @@ Public Class dChargesSubPattern
                                  " and b.BranchGrade = " & pBrGrade & " "
             Return (OpenDataTable(sSql, TableName, True))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSubPatternListForAcMst", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetSubPatternListForAcMst", gModuleName, True)
         End Try
     End Function
     Public Function GetSubPatternListForTrn(ByVal pBrGrade As Integer, ByVal pChgGrp As Byte) As DataTable
@@ -153,7 +153,7 @@ Public Class dChargesSubPattern
                                  " and b.BranchGrade = " & pBrGrade
             Return (OpenDataTable(sSql, TableName, True))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSubPatternListForTrn", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetSubPatternListForTrn", gModuleName, True)
         End Try
     End Function
 
@@ -199,7 +199,7 @@ Public Class dChargesSubPattern
 
             Return (OpenDataTable(sSql, TableName, True))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByChargeId", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListByChargeId", gModuleName, True)
         End Try
     End Function
 
@@ -217,7 +217,7 @@ Public Class dChargesSubPattern
             ' Only the first matching row's ApplyAmtType is used.
             GetBaseTypeForPatSubPat = CType(CInt(Val(dt.Rows(0).Item("ApplyAmtType"))), EnumClass.ChgApplyAmtTypeEnum)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBaseTypeForPatSubPat", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetBaseTypeForPatSubPat", gModuleName, True)
         Finally
             dt = Nothing
         End Try
@@ -229,7 +229,7 @@ Public Class dChargesSubPattern
                                  " from chargessubpattern "
             Return (OpenDataTable(sSql, TableName, True))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
     Public Function GetListByChargeIdNew(ByVal pChargeId As Integer, ByVal pBranchId As Integer) As DataTable
@@ -254,7 +254,7 @@ Public Class dChargesSubPattern
             End If
             Return (OpenDataTable(sSql, TableName, True))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByChargeId", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListByChargeId", gModuleName, True)
         End Try
     End Function
 

@@ -1,7 +1,7 @@
 #Region "Imports"
 Imports System.Data
 Imports Solroza.Banking.CBS.CBSData.dbHelper
-Imports Solroza.Banking.CBS.Functions.basGen
+Imports Solroza.Banking.CBS.CBSData.basGen
 #End Region
 
 Public Class dChargesSubPatternSTaxMst
@@ -26,7 +26,7 @@ Public Class dChargesSubPatternSTaxMst
             dt = OpenDataTable(sQuery, TableName, True)
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -34,7 +34,7 @@ Public Class dChargesSubPatternSTaxMst
         Try
             Return UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 

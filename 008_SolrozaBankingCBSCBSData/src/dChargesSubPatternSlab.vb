@@ -27,7 +27,7 @@ Public Class dChargesSubPatternSlab
             End If
             GetRecord = OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -35,7 +35,7 @@ Public Class dChargesSubPatternSlab
         Try
             Return UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -50,7 +50,7 @@ Public Class dChargesSubPatternSlab
                  "'  order by PatternNo,SubPatternNo "
             Return (OpenDataTable(sSql, TableName, True))
         Catch ex As Exception
-            Throw VSTLError(ex, "getChosenSlabForPatSubPat", gModuleName, True)
+            Throw LANVOVEXError(ex, "getChosenSlabForPatSubPat", gModuleName, True)
         End Try
     End Function
 
@@ -67,7 +67,7 @@ Public Class dChargesSubPatternSlab
                  "' ORDER BY PatternNo,SubPatternNo "
             Return (OpenDataTable(sSql, TableName, True))
         Catch ex As Exception
-            Throw VSTLError(ex, "getChosenSlabForPatSubPat", gModuleName, True)
+            Throw LANVOVEXError(ex, "getChosenSlabForPatSubPat", gModuleName, True)
         End Try
     End Function
 
@@ -82,7 +82,7 @@ Public Class dChargesSubPatternSlab
                    " where 1=2"
             Return (OpenDataTable(sSql, TableName, True))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetEmptySlab", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetEmptySlab", gModuleName, True)
         End Try
     End Function
     Public Function AutoNo() As Integer
@@ -94,7 +94,7 @@ Public Class dChargesSubPatternSlab
             dt = OpenDataTable(sSql, TableName, True)
             AutoNo = CInt(IIf(IsDBNull(dt.Rows(0).Item(0)), 0, CInt(dt.Rows(0).Item(0))) + 1)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetEmptySlab", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetEmptySlab", gModuleName, True)
         End Try
     End Function
 
@@ -110,7 +110,7 @@ Public Class dChargesSubPatternSlab
             If dt.Rows.Count = 0 Then Exit Try
             GetMinSlabForDailyDepPreMat = CInt(Val(dt.Rows(0).Item("Auto") & ""))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMinSlabForDailyDepPreMat", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetMinSlabForDailyDepPreMat", gModuleName, True)
         End Try
     End Function
 

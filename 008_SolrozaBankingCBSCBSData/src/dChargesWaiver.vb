@@ -3,7 +3,7 @@ Imports System.Data
 Imports Solroza.Banking.CBS.CBSData.dbHelper
 Imports Solroza.Banking.CBS.Enums.EnumClass
 Imports Solroza.Banking.CBS.Enums.EnumCharges
-Imports Solroza.Banking.CBS.Functions.basGen
+Imports Solroza.Banking.CBS.CBSData.basGen
 #End Region
 
 
@@ -24,7 +24,7 @@ Public Class dChargesWaiver
             End If
             Return OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -43,7 +43,7 @@ Public Class dChargesWaiver
             Next
             Return UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 #End Region
@@ -62,7 +62,7 @@ Public Class dChargesWaiver
             End If
             Return OpenDataTable(strQry, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAcno_ChgType_Date", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByAcno_ChgType_Date", gModuleName, True)
         End Try
     End Function
 

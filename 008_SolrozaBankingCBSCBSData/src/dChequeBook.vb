@@ -19,7 +19,7 @@ Public Class dChequeBook
             Return OpenDataTable(sqlstring, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordOption2", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordOption2", gModuleName, True)
         Finally
 
         End Try
@@ -34,7 +34,7 @@ Public Class dChequeBook
             End If
             Return OpenDataTable(strsql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForTransaction", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordForTransaction", gModuleName, True)
         End Try
     End Function
 
@@ -57,7 +57,7 @@ Public Class dChequeBook
             Return OpenDataTable(sQuery, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -73,7 +73,7 @@ Public Class dChequeBook
         Try
             Return UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -95,7 +95,7 @@ Public Class dChequeBook
 
             Return OpenDataTable(strSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAlphaSeriesList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAlphaSeriesList", gModuleName, True)
         Finally
 
         End Try
@@ -118,7 +118,7 @@ Public Class dChequeBook
 
             Return OpenDataTable(sSql.ToString, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetValidChequeBookList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetValidChequeBookList", gModuleName, True)
         Finally
             sSql.Length = 0
             sSql = Nothing
@@ -140,7 +140,7 @@ Public Class dChequeBook
 
             Return ExecuteScalar(sSql, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedListForDayEnd", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedListForDayEnd", gModuleName, True)
         Finally
 
         End Try
@@ -165,7 +165,7 @@ Public Class dChequeBook
             End If
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetChequeStatus", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetChequeStatus", gModuleName, True)
         Finally
             rstCheques = Nothing
         End Try
@@ -192,7 +192,7 @@ Public Class dChequeBook
 
             Return OpenDataTable(sSql.ToString, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListOfAcnoByChqno", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListOfAcnoByChqno", gModuleName, True)
         Finally
 
             sSql = Nothing
@@ -217,7 +217,7 @@ Public Class dChequeBook
             Return OpenDataTable(strSql, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnUsedChqBookList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUnUsedChqBookList", gModuleName, True)
         Finally
 
         End Try
@@ -237,7 +237,7 @@ Public Class dChequeBook
             Return OpenDataTable(sSql, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToDeleteChequeBook", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListToDeleteChequeBook", gModuleName, True)
         Finally
 
         End Try
@@ -265,7 +265,7 @@ Public Class dChequeBook
             Return OpenDataTable(strSql, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListOfAllAccountNoByChqno", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListOfAllAccountNoByChqno", gModuleName, True)
         Finally
 
         End Try
@@ -278,7 +278,7 @@ Public Class dChequeBook
                                     "  and Authorised= 1 and Indicator <> 9 ORDER BY BranchCode,Pages,ChequeAlpha,ChequeNumber"
             Return OpenDataTable(strSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         Finally
 
         End Try
@@ -314,7 +314,7 @@ Public Class dChequeBook
             End If
             Return OpenDataTable(strSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForChequeBookPrinting", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForChequeBookPrinting", gModuleName, True)
         Finally
 
         End Try
@@ -330,7 +330,7 @@ Public Class dChequeBook
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckAlreadyCheqBkIssuedForNewIssue", gModuleName, True)
+            Throw LANVOVEXError(ex, "CheckAlreadyCheqBkIssuedForNewIssue", gModuleName, True)
         End Try
     End Function
 
@@ -338,7 +338,7 @@ Public Class dChequeBook
         Try
             Return ExecuteScalar("select " & GetIsNullForSQL() & "(code,0), alphacode from users where UPPER(alphacode) ='" & Replace(userid.ToUpper, "'", "''") & "'", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUserCode", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUserCode", gModuleName, True)
         End Try
     End Function
 
@@ -392,7 +392,7 @@ Public Class dChequeBook
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateMinBalanceInAcMst", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateMinBalanceInAcMst", gModuleName, True)
         End Try
     End Function
 
@@ -417,7 +417,7 @@ Public Class dChequeBook
             ExecuteQuery(sql, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "ChequebookWithdrawFacility", gModuleName, True)
+            Throw LANVOVEXError(ex, "ChequebookWithdrawFacility", gModuleName, True)
         End Try
     End Function
 
@@ -426,7 +426,7 @@ Public Class dChequeBook
             Dim strSql As String = "SELECT Acno,ChequeAlpha,ChequeNumber,Pages,UsedPages,IssuedDate,IssuedOperator,IssuedSupervisor,Indicator,RefDate,RefOperator,RefSupervisor,PaidInd,Authorised FROM ChequeBook WHERE chequeNumber=" & ChequeNumber & "  and Authorised= 1 and Indicator <> 9 ORDER BY BranchCode,Pages,ChequeAlpha,ChequeNumber"
             Return OpenDataTable(strSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLoose", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetLoose", gModuleName, True)
         End Try
     End Function
 
@@ -634,7 +634,7 @@ Public Class dChequeBook
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkChequePaidUtilist", gModuleName, True)
+            Throw LANVOVEXError(ex, "MarkChequePaidUtilist", gModuleName, True)
         Finally
             If Not rstAccountNumbers Is Nothing Then
                 rstAccountNumbers.Clear()
@@ -665,7 +665,7 @@ Public Class dChequeBook
                       " Order By p.PaidDate Desc"
             Return OpenDataTable(strSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListAllAcnoChequeNoForChqLeft", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListAllAcnoChequeNoForChqLeft", gModuleName, True)
         End Try
     End Function
 
@@ -683,7 +683,7 @@ Public Class dChequeBook
             End If
             Return OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForStopPayTrn", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordForStopPayTrn", gModuleName, True)
         End Try
     End Function
 
@@ -709,7 +709,7 @@ Public Class dChequeBook
 
             Return OpenDataTable(sSql.ToString, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForChqLeafQuery", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForChqLeafQuery", gModuleName, True)
         Finally
             sSql = Nothing
         End Try
@@ -738,7 +738,7 @@ Public Class dChequeBook
             Return OpenDataTable(sql, "Accounts", True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetChequeAlphaListByChqNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetChequeAlphaListByChqNo", gModuleName, True)
         End Try
     End Function
 
@@ -758,7 +758,7 @@ Public Class dChequeBook
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetValidChqueUnPaid", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetValidChqueUnPaid", gModuleName, True)
         Finally
             dt = Nothing
         End Try
@@ -772,7 +772,7 @@ Public Class dChequeBook
 
             Return IIf(ExecuteQuery(sbQuery.ToString, True, 180) = 0, False, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertIntoChequeUnPaidMarking", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertIntoChequeUnPaidMarking", gModuleName, True)
         Finally
             sbQuery = Nothing
         End Try
@@ -787,7 +787,7 @@ Public Class dChequeBook
             End If
             Return OpenDataTable(sSql, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetChqUnPaidMarkList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetChqUnPaidMarkList", gModuleName, True)
         End Try
     End Function
 
@@ -815,7 +815,7 @@ Public Class dChequeBook
             Return IIf(ExecuteQuery(sbQuery.ToString, True, 180) = 0, False, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateChequeUnPaidMarking", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateChequeUnPaidMarking", gModuleName, True)
         Finally
             sbQuery = Nothing
         End Try
@@ -835,7 +835,7 @@ Public Class dChequeBook
             End If
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnPaidChequeStatus", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUnPaidChequeStatus", gModuleName, True)
         Finally
             rstCheques = Nothing
         End Try
@@ -864,7 +864,7 @@ Public Class dChequeBook
             End If
             Return objTmpCount
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNoOfChequbooksIssuedInFinYear", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNoOfChequbooksIssuedInFinYear", gModuleName, True)
         Finally
             sbQuery.Length = 0
             sbQuery = Nothing
@@ -885,7 +885,7 @@ Public Class dChequeBook
 
             Return IIf(ExecuteQuery(sbQuery.ToString, True, 180) = 0, False, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertIntoChequeUnPaidMarking", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertIntoChequeUnPaidMarking", gModuleName, True)
         Finally
             sbQuery = Nothing
         End Try

@@ -28,7 +28,7 @@ Public Class dChequeBookIndentPara
                 " and UPPER(SchemeAlpha)='" & pSchemeAlpha.Trim.Replace("'", "''") & "' and UPPER(Series)='" & pSeries.Trim.Replace("'", "''") & "'"
             dt = OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
 
         Return dt
@@ -38,7 +38,7 @@ Public Class dChequeBookIndentPara
         Try
             Return UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -48,7 +48,7 @@ Public Class dChequeBookIndentPara
             ' ChequeBookIndentPara name.
             Return OpenDataTable("Select GradeId as Code,GradeDesc as Name from branchGrade", TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBranchGrade", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetBranchGrade", gModuleName, True)
         End Try
     End Function
 End Class

@@ -17,7 +17,7 @@ Public Class dChequeBookNotAllowAcMst
             Dim sQuery As String = dbHelper.GetSelectQuery(TableName) & " WHERE (Status is null or Status <> 9) AND Auto=" & AutoNo
             GetRecord = OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -26,7 +26,7 @@ Public Class dChequeBookNotAllowAcMst
             Dim sQuery As String = dbHelper.GetSelectQuery(TableName) & " WHERE (Status is null or Status <> 9) AND AcNo=" & AcNo
             GetRecordByAcNo = OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAcNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByAcNo", gModuleName, True)
         Finally
 
         End Try
@@ -44,7 +44,7 @@ Public Class dChequeBookNotAllowAcMst
                 CheckAcNoExist = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckAcNoExist", gModuleName, True)
+            Throw LANVOVEXError(ex, "CheckAcNoExist", gModuleName, True)
         Finally
 
         End Try
@@ -58,7 +58,7 @@ Public Class dChequeBookNotAllowAcMst
                                     & " WHERE a.BranchCode=" & BranchCode & " AND (a.Status is null or  a.Status <> 9) And (a.Authorised is null or a.Authorised=0) ORDER BY a.AcNo"
             GetListForUnAuthorisedMarkEntries = OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForUnAuthorisedMarkEntries", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForUnAuthorisedMarkEntries", gModuleName, True)
         Finally
 
         End Try
@@ -71,7 +71,7 @@ Public Class dChequeBookNotAllowAcMst
                                     & " WHERE a.BranchCode=" & BranchCode & " AND (a.Status is null or a.Status <> 9) And ( a.Authorised is null or a.Authorised=2) ORDER BY a.AcNo"
             GetListForUnAuthorisedUnMarkEntries = OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForUnAuthorisedUnMarkEntries", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForUnAuthorisedUnMarkEntries", gModuleName, True)
         Finally
 
         End Try
@@ -89,7 +89,7 @@ Public Class dChequeBookNotAllowAcMst
         Dim strUserDeptCondition As String = ""
         Try
             ' The branch row must exist, because Rows(0) on an empty result throws and the
-            ' error is rethrown through VSTLError.
+            ' error is rethrown through LANVOVEXError.
             dtBrn = objBrn.GetRecord(pBranchCode, Nothing)
             If Not IsDBNull(dtBrn.Rows(0).Item("UserDeptWiseAutho")) Then
                 If dtBrn.Rows(0).Item("UserDeptWiseAutho") = 1 Then
@@ -122,7 +122,7 @@ Public Class dChequeBookNotAllowAcMst
 
             GetListForUnAuthorisedEntries = OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForUnAuthorisedEntries", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForUnAuthorisedEntries", gModuleName, True)
         Finally
             ' This also runs after the early empty return.
             If Not dtBrn Is Nothing Then
@@ -155,7 +155,7 @@ Public Class dChequeBookNotAllowAcMst
 
             InsertUpdateRecord = UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -165,7 +165,7 @@ Public Class dChequeBookNotAllowAcMst
             ' table gives 1.
             GetNextAuto = ExecuteScalar("SELECT " & GetIsNullForSQL() & "(MAX(Auto),0) + 1 FROM ChequeBookNotAllowAcMst ", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextAuto", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNextAuto", gModuleName, True)
         Finally
 
         End Try
@@ -181,7 +181,7 @@ Public Class dChequeBookNotAllowAcMst
             sQuery &= " ORDER BY AcNo"
             GetList = OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         Finally
 
         End Try

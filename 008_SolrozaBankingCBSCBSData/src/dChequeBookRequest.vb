@@ -23,7 +23,7 @@ Public Class dChequeBookRequest
             Return OpenDataTable(sQuery, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -42,7 +42,7 @@ Public Class dChequeBookRequest
             End If
             Return UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -64,7 +64,7 @@ Public Class dChequeBookRequest
                     & " Order By Auto"
             GetList = OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 
@@ -73,7 +73,7 @@ Public Class dChequeBookRequest
             ' Deleted rows are counted as well. An empty table gives 1.
             GetNextAutoNo = ExecuteScalar("Select " & GetIsNullForSQL() & "(Max(Auto),0)+1 As AutoNo From ChequeBookRequest", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextAutoNo", "DataCommon", True)
+            Throw LANVOVEXError(ex, "GetNextAutoNo", "DataCommon", True)
         Finally
 
         End Try
@@ -111,7 +111,7 @@ Public Class dChequeBookRequest
             sQuery = sQuery & strUserDeptCondition
             GetUnAuthorisedList = OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedList", gModuleName, True)
         Finally
         End Try
     End Function
@@ -123,7 +123,7 @@ Public Class dChequeBookRequest
             strSQLString = " Update ChequeBookRequest Set Status = 9 Where Auto = " & iAuto
             DeleteChequeBookRequest = ExecuteQuery(strSQLString, True, 180)
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteChequeBookRequest", gModuleName, True)
+            Throw LANVOVEXError(ex, "DeleteChequeBookRequest", gModuleName, True)
         End Try
     End Function
 
@@ -161,7 +161,7 @@ Public Class dChequeBookRequest
 
             GetChequeDataForAscii = OpenDataTable(sQuery, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetChequeDataForAscii", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetChequeDataForAscii", gModuleName, True)
         End Try
     End Function
 

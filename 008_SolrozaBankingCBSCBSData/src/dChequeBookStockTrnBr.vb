@@ -29,7 +29,7 @@ Public Class dChequeBookStockTrnBr
 
         Catch ex As Exception
 
-            Throw basGen.VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetRecord", gModuleName, True)
 
         End Try
     End Function
@@ -61,7 +61,7 @@ Public Class dChequeBookStockTrnBr
             InsertUpdateRecord = UpdateDataTable(dt, True)
         Catch ex As Exception
 
-            Throw basGen.VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
 
         End Try
     End Function
@@ -105,7 +105,7 @@ Public Class dChequeBookStockTrnBr
 
         Catch ex As Exception
 
-            Throw basGen.VSTLError(ex, "GetAvailableSeriesForIssue", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetAvailableSeriesForIssue", gModuleName, True)
 
         Finally
             If sbQuery IsNot Nothing Then sbQuery = Nothing
@@ -136,7 +136,7 @@ Public Class dChequeBookStockTrnBr
 
         Catch ex As Exception
 
-            Throw basGen.VSTLError(ex, "GetListToMarkForTeller", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetListToMarkForTeller", gModuleName, True)
 
         End Try
 
@@ -166,7 +166,7 @@ Public Class dChequeBookStockTrnBr
 
         Catch ex As Exception
 
-            Throw basGen.VSTLError(ex, "GetListToMarkCustomer", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetListToMarkCustomer", gModuleName, True)
 
         End Try
     End Function
@@ -196,7 +196,7 @@ Public Class dChequeBookStockTrnBr
 
         Catch ex As Exception
 
-            Throw basGen.VSTLError(ex, "Mark_UnMarkChequeBooksAsLoose", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "Mark_UnMarkChequeBooksAsLoose", gModuleName, True)
 
         End Try
 
@@ -243,7 +243,7 @@ Public Class dChequeBookStockTrnBr
 
         Catch ex As Exception
 
-            Throw basGen.VSTLError(ex, "GetSeriesListToMarkReturnByTellerToBr", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetSeriesListToMarkReturnByTellerToBr", gModuleName, True)
 
         End Try
 
@@ -268,7 +268,7 @@ Public Class dChequeBookStockTrnBr
 
         Catch ex As Exception
 
-            Throw basGen.VSTLError(ex, "GetListToMarkReturnToBr", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetListToMarkReturnToBr", gModuleName, True)
 
         End Try
     End Function
@@ -302,7 +302,7 @@ Public Class dChequeBookStockTrnBr
 
         Catch ex As Exception
 
-            Throw basGen.VSTLError(ex, "GetSeriesListToReturnToHO", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetSeriesListToReturnToHO", gModuleName, True)
 
         End Try
     End Function
@@ -335,7 +335,7 @@ Public Class dChequeBookStockTrnBr
 
         Catch ex As Exception
 
-            Throw basGen.VSTLError(ex, "GetListToMarkReturnToHO", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetListToMarkReturnToHO", gModuleName, True)
 
         End Try
     End Function
@@ -359,7 +359,7 @@ Public Class dChequeBookStockTrnBr
 
         Catch ex As Exception
 
-            Throw basGen.VSTLError(ex, "GetListForReturnToHOAutho", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetListForReturnToHOAutho", gModuleName, True)
 
         End Try
 
@@ -388,7 +388,7 @@ Public Class dChequeBookStockTrnBr
             strSQL = "select auto,userid,status from chequebookstocktrnbr where branchcode=" & lgBranchId & " and UPPER(series)='" & strSeries.ToUpper().Replace("'", "''") & "' and startpage between " & lgStartNo & " and " & (lgStartNo + (intPages * lgNoofBooks) - 1) & " and (IsLooseCheqBook Is Null Or IsLooseCheqBook=0) and status <> 0 and userid is not null " & strSubSQL
             IsValidForIssueToTeller = OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "IsValidForIssueToTeller", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "IsValidForIssueToTeller", gModuleName, True)
 
         End Try
 
@@ -409,7 +409,7 @@ Public Class dChequeBookStockTrnBr
             strSQL = "select auto,userid,status from chequebookstocktrnbr where branchcode=" & lgBranchId & " and UPPER(series)='" & strSeries.ToUpper().Replace("'", "''") & "' and startpage between " & lgStartNo & " and " & (lgStartNo + (intPages * lgNoofBooks) - 1) & " and (isloosecheqbook is null or isloosecheqbook=0) and (status = 0 or status is null) and (userid=0 or userid is null) " & strSubSQL
             IsStockAvailableForIssueToTeller = OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "IsStockAvailableForIssueToTeller", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "IsStockAvailableForIssueToTeller", gModuleName, True)
 
         End Try
 
@@ -446,7 +446,7 @@ Public Class dChequeBookStockTrnBr
 
             IsValidForIssueToCustomer = OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "IsValidForIssueToCustomer", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "IsValidForIssueToCustomer", gModuleName, True)
 
         End Try
 
@@ -462,7 +462,7 @@ Public Class dChequeBookStockTrnBr
             strSQL = "select auto,status from chequebookstocktrnbr where branchcode=" & lgBranchId & " and UPPER(series)='" & strSeries.ToUpper().Replace("'", "''") & "' and startpage between " & lgStartNo & " and " & (lgStartNo + (intPages * lgNoofBooks) - 1) & " and (isloosecheqbook is null or isloosecheqbook=0) and (status = 0 or status is null) "
             IsStockAvailableLooseChequeBk = OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "IsStockAvailableLooseChequeBk", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "IsStockAvailableLooseChequeBk", gModuleName, True)
 
         End Try
 
@@ -495,7 +495,7 @@ Public Class dChequeBookStockTrnBr
 
             IsStockAvailableForIssueToCustomer = OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "IsStockAvailableForIssueToCustomer", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "IsStockAvailableForIssueToCustomer", gModuleName, True)
 
         End Try
 
@@ -527,7 +527,7 @@ Public Class dChequeBookStockTrnBr
 
         Catch ex As Exception
 
-            Throw basGen.VSTLError(ex, "BrChqBookRegReport", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "BrChqBookRegReport", gModuleName, True)
 
         End Try
 
@@ -557,7 +557,7 @@ Public Class dChequeBookStockTrnBr
 
         Catch ex As Exception
 
-            Throw basGen.VSTLError(ex, "BrChqBookSummaryReport", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "BrChqBookSummaryReport", gModuleName, True)
 
         End Try
 
@@ -590,7 +590,7 @@ Public Class dChequeBookStockTrnBr
 
         Catch ex As Exception
 
-            Throw basGen.VSTLError(ex, "DispatchToCustomerByBrReport", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "DispatchToCustomerByBrReport", gModuleName, True)
 
         End Try
 
@@ -610,7 +610,7 @@ Public Class dChequeBookStockTrnBr
 
         Catch ex As Exception
 
-            Throw basGen.VSTLError(ex, "GetListForAcknowledgement", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetListForAcknowledgement", gModuleName, True)
 
         End Try
 
@@ -632,7 +632,7 @@ Public Class dChequeBookStockTrnBr
 
         Catch ex As Exception
 
-            Throw basGen.VSTLError(ex, "MarkAcknowledgement", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "MarkAcknowledgement", gModuleName, True)
 
         End Try
 
@@ -657,7 +657,7 @@ Public Class dChequeBookStockTrnBr
 
         Catch ex As Exception
 
-            Throw basGen.VSTLError(ex, "GetUniqueRecordByParam", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetUniqueRecordByParam", gModuleName, True)
 
         End Try
     End Function
@@ -695,7 +695,7 @@ Public Class dChequeBookStockTrnBr
 
         Catch ex As Exception
 
-            Throw basGen.VSTLError(ex, "GetListToMarkLostAtBranchLevel", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetListToMarkLostAtBranchLevel", gModuleName, True)
 
         End Try
     End Function
@@ -730,7 +730,7 @@ Public Class dChequeBookStockTrnBr
 
         Catch ex As Exception
 
-            Throw basGen.VSTLError(ex, "GetAvailableSeriesForLostEntry", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetAvailableSeriesForLostEntry", gModuleName, True)
 
         End Try
     End Function
@@ -757,7 +757,7 @@ Public Class dChequeBookStockTrnBr
 
         Catch ex As Exception
 
-            Throw basGen.VSTLError(ex, "GetRecordForTransaction", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetRecordForTransaction", gModuleName, True)
 
         End Try
 
@@ -790,7 +790,7 @@ Public Class dChequeBookStockTrnBr
 
         Catch ex As Exception
 
-            Throw basGen.VSTLError(ex, "IsStockAvailForLost", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "IsStockAvailForLost", gModuleName, True)
 
         End Try
     End Function
@@ -818,7 +818,7 @@ Public Class dChequeBookStockTrnBr
 
         Catch ex As Exception
 
-            Throw basGen.VSTLError(ex, "GetRecordForDeletionMarking", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetRecordForDeletionMarking", gModuleName, True)
 
         End Try
     End Function
@@ -858,7 +858,7 @@ Public Class dChequeBookStockTrnBr
 
         Catch ex As Exception
 
-            Throw basGen.VSTLError(ex, "GetChequeBookIssuetoBr", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetChequeBookIssuetoBr", gModuleName, True)
         End Try
 
     End Function
@@ -882,7 +882,7 @@ Public Class dChequeBookStockTrnBr
 
         Catch ex As Exception
 
-            Throw basGen.VSTLError(ex, "GetDespatchCustomerSeries", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetDespatchCustomerSeries", gModuleName, True)
         End Try
 
     End Function

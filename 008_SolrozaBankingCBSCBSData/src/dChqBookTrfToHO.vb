@@ -24,7 +24,7 @@ Public Class dChqBookTrfToHO
             End If
             Return OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 #End Region
@@ -42,7 +42,7 @@ Public Class dChqBookTrfToHO
             Dim status As Boolean = UpdateDataTable(dt, True)
             Return status
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 #End Region
@@ -69,7 +69,7 @@ Public Class dChqBookTrfToHO
                 Return OpenDataTable(.ToString, TableName, True)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAvailableSeriesForIssue", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAvailableSeriesForIssue", gModuleName, True)
         Finally
             If Not sbQuery Is Nothing Then
                 sbQuery = Nothing
@@ -94,7 +94,7 @@ Public Class dChqBookTrfToHO
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByBatchId", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListByBatchId", gModuleName, True)
         Finally
             If Not sbQuery Is Nothing Then
                 sbQuery = Nothing
@@ -117,7 +117,7 @@ Public Class dChqBookTrfToHO
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForAutho", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordForAutho", gModuleName, True)
         Finally
             If Not sbQuery Is Nothing Then
                 sbQuery = Nothing
@@ -166,7 +166,7 @@ Public Class dChqBookTrfToHO
             End If
 
     Catch ex As Exception
-            Throw VSTLError(ex, "updateForPassReject", gModuleName, True)
+            Throw LANVOVEXError(ex, "updateForPassReject", gModuleName, True)
         Finally
             If Not strSql Is Nothing Then
                 strSql = Nothing
@@ -208,7 +208,7 @@ Public Class dChqBookTrfToHO
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "updateForPassRejectForHOReturn", gModuleName, True)
+            Throw LANVOVEXError(ex, "updateForPassRejectForHOReturn", gModuleName, True)
         Finally
             If Not strSql Is Nothing Then
                 strSql = Nothing
@@ -228,7 +228,7 @@ Public Class dChqBookTrfToHO
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForHoChqReceive", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForHoChqReceive", gModuleName, True)
         Finally
             If Not sbQuery Is Nothing Then
                 sbQuery = Nothing

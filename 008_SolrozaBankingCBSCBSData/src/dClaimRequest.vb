@@ -31,7 +31,7 @@ Public Class dClaimRequest
             End If
             Return OpenDataTable(SQLQuery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -45,7 +45,7 @@ Public Class dClaimRequest
                 & "' and branchcode =" & intBranchcode
             Return OpenDataTable(SQLQuery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -56,7 +56,7 @@ Public Class dClaimRequest
             Next
             InsertUpdateRecord = UpdateDataTable(rs)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -70,7 +70,7 @@ Public Class dClaimRequest
                 & " from ClaimRequest where branchcode = " & intBranchcode & " and " & GetIsNullForSQL() & "(isprocess,0)=0 and " & GetIsNullForSQL() & "(ModeofPayment,0)=1 "
             Return OpenDataTable(sSQL)
         Catch ex As Exception
-            Throw VSTLError(ex, "getlistforPayorderIssue", gModuleName)
+            Throw LANVOVEXError(ex, "getlistforPayorderIssue", gModuleName)
         End Try
 
     End Function
@@ -83,7 +83,7 @@ Public Class dClaimRequest
             sSQL = "select * from ClaimRequest  where processdate ='" & GetDateStringForSQL(dtClaimIssueDate) & "' and " & GetIsNullForSQL() & "(isprocess,0)=1 and status =0"
             Return OpenDataTable(sSQL)
         Catch ex As Exception
-            Throw VSTLError(ex, "getListOfInsurancePremiumReceived", gModuleName)
+            Throw LANVOVEXError(ex, "getListOfInsurancePremiumReceived", gModuleName)
         End Try
 
     End Function

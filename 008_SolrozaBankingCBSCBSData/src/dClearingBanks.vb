@@ -21,7 +21,7 @@ Public Class dClearingBanks
             End If
             Return OpenDataTable(sQuery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
 
     End Function
@@ -30,7 +30,7 @@ Public Class dClearingBanks
         Try
             Return UpdateDataTable(dt)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
 
     End Function
@@ -48,7 +48,7 @@ Public Class dClearingBanks
             End If
             rs = OpenDataTable(sSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
         Return rs
     End Function
@@ -59,7 +59,7 @@ Public Class dClearingBanks
             ' Only banks whose agentcode is 0 or null are listed for the city.
             Return OpenDataTable("select code,name from clearingbanks where citycode=" & intCityCode & " and (agentcode=0 or agentcode is null)", TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAgentList", gModuleName)
+            Throw LANVOVEXError(ex, "GetAgentList", gModuleName)
         End Try
     End Function
 
@@ -78,7 +78,7 @@ Public Class dClearingBanks
             End If
             Return False
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckDuplicate", gModuleName)
+            Throw LANVOVEXError(ex, "CheckDuplicate", gModuleName)
         End Try
     End Function
     ' GetBanksListByCityCode for doing Transactions, gives all Banks based on Citycode without any condition.
@@ -88,7 +88,7 @@ Public Class dClearingBanks
             ' the city.
             Return OpenDataTable("select code,name from clearingbanks where citycode=" & intCityCode & " order by code", TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBanksListByCityCode", gModuleName)
+            Throw LANVOVEXError(ex, "GetBanksListByCityCode", gModuleName)
         End Try
     End Function
 
@@ -99,7 +99,7 @@ Public Class dClearingBanks
 
             Return OpenDataTable(SQLQuery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByCity_BankCode", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByCity_BankCode", gModuleName)
         End Try
     End Function
 
@@ -117,7 +117,7 @@ Public Class dClearingBanks
                 Return CInt(obj)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "getSelfClgBankCode", gModuleName)
+            Throw LANVOVEXError(ex, "getSelfClgBankCode", gModuleName)
         End Try
 
     End Function

@@ -20,7 +20,7 @@ Public Class dClearingBranches
             End If
             Return OpenDataTable(sQuery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -28,7 +28,7 @@ Public Class dClearingBranches
         Try
             Return UpdateDataTable(dt)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -48,7 +48,7 @@ Public Class dClearingBranches
             rs = OpenDataTable(sSQL, TableName)
         Catch ex As Exception
             rs = Nothing
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
 
         End Try
@@ -73,7 +73,7 @@ Public Class dClearingBranches
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckDuplicate", gModuleName)
+            Throw LANVOVEXError(ex, "CheckDuplicate", gModuleName)
         Finally
         End Try
     End Function
@@ -92,7 +92,7 @@ Public Class dClearingBranches
             sSQL = sSQL & " order by code"
             Return OpenDataTable(sSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByCity_BrCode", gModuleName)
+            Throw LANVOVEXError(ex, "GetListByCity_BrCode", gModuleName)
         End Try
     End Function
 
@@ -105,7 +105,7 @@ Public Class dClearingBranches
                         & " and bankcode=" & intBkCode
             Return OpenDataTable(SQLQuery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByCity_Bank_BrCode", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByCity_Bank_BrCode", gModuleName)
         End Try
     End Function
 
@@ -116,7 +116,7 @@ Public Class dClearingBranches
             SQLQuery = dbHelper.GetSelectQuery("clearingbranches") & " where citycode=" & intCityCode & " and bankcode=" & intBkCode
             dt = OpenDataTable(SQLQuery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByCity_BankCode", gModuleName)
+            Throw LANVOVEXError(ex, "GetListByCity_BankCode", gModuleName)
         End Try
         ' dt stays Nothing only if the open fails, and then the Catch rethrows, so a return always
         ' carries the table.

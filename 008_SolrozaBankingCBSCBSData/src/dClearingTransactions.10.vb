@@ -197,7 +197,7 @@ Partial Public Class dClearingTransactions
             BuildRecordSetForSlips = OpenDataTable(SQL, "", True)
 
         Catch objException As Exception
-            Throw VSTLError(objException, "BuildRecordSetForSlips", gModuleName, True)
+            Throw LANVOVEXError(objException, "BuildRecordSetForSlips", gModuleName, True)
         Finally
         End Try
     End Function
@@ -224,7 +224,7 @@ Partial Public Class dClearingTransactions
             Query = Query & " and " & GetIsNullForSQL() & "(status,0)=0  and lotno > 0 group by trndate"
             Return OpenDataTable(Query, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBookingDateList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetBookingDateList", gModuleName, True)
         Finally
         End Try
     End Function
@@ -268,7 +268,7 @@ Partial Public Class dClearingTransactions
             dt.TableName = "ClearingSlipBooking"
             bOK = UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateSlipBooking", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateSlipBooking", gModuleName, True)
         Finally
             ' dt is passed ByVal, so this clears only the local reference and leaves the caller's
             ' table in place.
@@ -287,7 +287,7 @@ Partial Public Class dClearingTransactions
                 Auto = CType(objResult, Long) + 1
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextAutoForSlipBooking", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNextAutoForSlipBooking", gModuleName, True)
         End Try
         Return Auto
     End Function
@@ -301,7 +301,7 @@ Partial Public Class dClearingTransactions
                 Auto = CType(objResult, Long) + 1
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextBatchAutoForSlipBooking", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNextBatchAutoForSlipBooking", gModuleName, True)
         End Try
         Return Auto
     End Function
@@ -318,7 +318,7 @@ Partial Public Class dClearingTransactions
                 Dt = OpenDataTable(dbHelper.GetSelectQuery("ClearingSlipBooking") & " WHERE " & GetIsNullForSQL() & "(IsPosted,0) = " & isAutho & " AND BatchAuto=" & BatchAuto & " AND BranchCode=" & BranchCode & " and clgauto is not null ", "ClearingSlipBooking", True)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSlipBookingRecords", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetSlipBookingRecords", gModuleName, True)
         End Try
         Return Dt
     End Function
@@ -341,7 +341,7 @@ Partial Public Class dClearingTransactions
             Dt = OpenDataTable(Query, "ClearingSlipBooking", True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNotPostedSlipBookingBatch", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNotPostedSlipBookingBatch", gModuleName, True)
         End Try
         Return Dt
     End Function
@@ -355,7 +355,7 @@ Partial Public Class dClearingTransactions
             ExecuteQuery(sb, True, 180)
             bOK = True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateSlipBookingAmount", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateSlipBookingAmount", gModuleName, True)
         End Try
         Return bOK
     End Function
@@ -368,7 +368,7 @@ Partial Public Class dClearingTransactions
             ExecuteQuery(sb, True, 180)
             bOK = True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateSlipBookingTotalCheque", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateSlipBookingTotalCheque", gModuleName, True)
         End Try
         Return bOK
     End Function
@@ -381,7 +381,7 @@ Partial Public Class dClearingTransactions
             ExecuteQuery(sb, True, 180)
             bOK = True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateClgAutoForSlipBooking", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateClgAutoForSlipBooking", gModuleName, True)
         End Try
         Return bOK
     End Function
@@ -397,7 +397,7 @@ Partial Public Class dClearingTransactions
             ExecuteQuery(sb, True, 180)
             bOK = True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateDailyAutoForSlipBooking", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateDailyAutoForSlipBooking", gModuleName, True)
         End Try
         Return bOK
     End Function
@@ -424,7 +424,7 @@ Partial Public Class dClearingTransactions
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBookingClgSummary", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetBookingClgSummary", gModuleName, True)
         End Try
         Return Dt
     End Function

@@ -87,7 +87,7 @@ Partial Public Class dClearingTransactions
 
             Return OpenDataTable(sSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "BuildRecordSetForReturnAscii", gModuleName)
+            Throw LANVOVEXError(ex, "BuildRecordSetForReturnAscii", gModuleName)
         End Try
 
 
@@ -110,7 +110,7 @@ Partial Public Class dClearingTransactions
             ' The function either returns True or throws; False never reaches the caller.
             DeleteSlipBookingBatch = True
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteSlipBookingBatch", gModuleName)
+            Throw LANVOVEXError(ex, "DeleteSlipBookingBatch", gModuleName)
         End Try
     End Function
     Public Function MarkEntryInAlertPoolForCreditClg(ByVal BranchID As Integer, ByVal vrClgDate As Object, Optional ByRef iClgType As Object = Nothing, Optional ByRef vrAutoNos As Object = Nothing) As Boolean
@@ -419,7 +419,7 @@ Partial Public Class dClearingTransactions
             sSQL = dbHelper.GetSelectQuery("ClearingSlipBooking") & " WHERE ClgAuto=" & ClgAuto & " AND BranchCode=" & BranchCode & " AND TrnDate = '" & GetDateStringForSQL(TrnDate) & "'"
             GetSlipBookingRecordsForClgAuto = OpenDataTable(sSQL, "ClearingSlipBooking")
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSlipBookingRecordsForClgAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetSlipBookingRecordsForClgAuto", gModuleName)
         End Try
     End Function
 
@@ -461,7 +461,7 @@ Partial Public Class dClearingTransactions
             GetRecordForCTSMarkReturn = OpenDataTable(sSQL, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForCTSMarkReturn", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordForCTSMarkReturn", gModuleName)
         End Try
 
     End Function

@@ -37,7 +37,7 @@ Partial Public Class dClearingTransactions
             Return OpenDataTable(sqlStr, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRsForInwardBills", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRsForInwardBills", gModuleName, True)
         End Try
     End Function
 
@@ -66,7 +66,7 @@ Partial Public Class dClearingTransactions
             Return OpenDataTable(sqlStr, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRsForNewFD", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRsForNewFD", gModuleName, True)
         End Try
     End Function
 
@@ -92,7 +92,7 @@ Partial Public Class dClearingTransactions
             Return OpenDataTable(sqlStr, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRsForNewRD", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRsForNewRD", gModuleName, True)
         End Try
     End Function
 
@@ -118,7 +118,7 @@ Partial Public Class dClearingTransactions
             Return OpenDataTable(sqlStr, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRsForLoanPrecloser", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRsForLoanPrecloser", gModuleName, True)
         End Try
     End Function
 
@@ -144,7 +144,7 @@ Partial Public Class dClearingTransactions
             Return OpenDataTable(sqlStr, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRsForLoanSubsidy", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRsForLoanSubsidy", gModuleName, True)
         End Try
     End Function
 
@@ -163,7 +163,7 @@ Partial Public Class dClearingTransactions
             Return OpenDataTable(sqlStr, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMultipleSlipClgAutho", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetMultipleSlipClgAutho", gModuleName, True)
         End Try
     End Function
 
@@ -185,7 +185,7 @@ Partial Public Class dClearingTransactions
                 Return CInt(TDBatchObj)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMultipleSlipClgAutho", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetMultipleSlipClgAutho", gModuleName, True)
         Finally
         End Try
 
@@ -201,11 +201,11 @@ Partial Public Class dClearingTransactions
                 Return 0
             Else
                 ' CShort throws on values above 32767, and the error surfaces through
-                ' VSTLError.
+                ' LANVOVEXError.
                 Return CShort(scalrObj)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSelfBankIBBCode", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetSelfBankIBBCode", gModuleName, True)
         Finally
         End Try
     End Function
@@ -224,7 +224,7 @@ Partial Public Class dClearingTransactions
             Return False
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsDuplicateCheque", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsDuplicateCheque", gModuleName, True)
         End Try
     End Function
 
@@ -237,7 +237,7 @@ Partial Public Class dClearingTransactions
             sqlStr = "select ct.*,csp.PayeeAcNo from clearingtransactions ct  inner join  ClearingSlipBooking csp on ct.auto = csp.clgauto and ct.trndate=csp.trndate   and ct.branchcode= csp.branchcode and ct.acno =csp.acno   and ct.status=0 and ct.authorised=0 and csp.IsPosted=1 and csp.BatchAuto=" & BatchAuto & " AND csp.BranchCode=" & BranchCode
             retTable = OpenDataTable(sqlStr, "ClearingSlipBooking", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSlipBookinClgTranRecords", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetSlipBookinClgTranRecords", gModuleName, True)
         End Try
         Return retTable
     End Function
@@ -251,7 +251,7 @@ Partial Public Class dClearingTransactions
             ' The 180-second timeout allows for long lists of Auto numbers.
             ExecuteQuery(sqlStr, True, 180)
         Catch ex As Exception
-            Throw VSTLError(ex, "updatePremiumRec", gModuleName, True)
+            Throw LANVOVEXError(ex, "updatePremiumRec", gModuleName, True)
         End Try
     End Function
 
@@ -280,7 +280,7 @@ Partial Public Class dClearingTransactions
             sqlStr = "select l.*,c.ValueAuto,c.Amount,c.EntryNode,c.Operator,c.currencycode,c.ChequeNumber,c.AcNo from ClearingTransactions c, LoanPaymentFromSalaryDue l  where c.trndate=l.RefDate and l.RefAuto=c.Auto and l.ReceivedCrDr=2 and l.ReceivedInd=1 and c.BranchCode=l.RefBranchCode and " & GetIsNullForSQL() & "(c.Status,0)=2 And c.Authorised=1 And (c.LockTrn=0 Or c.LockTrn Is Null) And (c.CreditMultiIndicator=0 Or c.CreditMultiIndicator Is Null) And c.LotNo>0 And  C.BranchCode=" & BranchID & " And C.TrnDate='" & CDate(vrClgDate).ToString(SQLDATEFORMAT(False)) & "' " & sqlWhere
             Return OpenDataTable(sqlStr, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRsForLoanPaymentFromSalaryDue", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRsForLoanPaymentFromSalaryDue", gModuleName, True)
         End Try
     End Function
 
@@ -320,7 +320,7 @@ Partial Public Class dClearingTransactions
                 cmdClearing.CommandTimeout = 180
                 cmdClearing.ExecuteNonQuery()
                 ' The value is read only after ExecuteNonQuery. A null return makes CInt
-                ' throw, and VSTLError wraps that error.
+                ' throw, and LANVOVEXError wraps that error.
                 iNextClgAuto = CInt(firstParam.Value)
             Else
                 cmdClearing.Parameters.Add(GetDBParameter(cmdClearing, "@BranchCode", DbType.Int32, iBranchId, ParameterDirection.Input))
@@ -338,7 +338,7 @@ Partial Public Class dClearingTransactions
 
             Return iNextClgAuto
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextClgAutoBySP", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNextClgAutoBySP", gModuleName, True)
         Finally
             If Not IsNothing(conClearing) AndAlso conClearing.State = ConnectionState.Open Then
                 conClearing.Close()

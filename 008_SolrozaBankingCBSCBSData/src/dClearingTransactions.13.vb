@@ -50,7 +50,7 @@ Partial Public Class dClearingTransactions
                             & " and a.serialno not in (select isnull(serialno,0) from " & chequeCountTable & ") "
             Return OpenDataTable(sBuilder, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCTSInwardClearingUnAuthorisedListWithMultipleAC", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCTSInwardClearingUnAuthorisedListWithMultipleAC", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -91,7 +91,7 @@ Partial Public Class dClearingTransactions
                             & " inner join micrtransactioncode m on a.transcode = m.trncode and m.basetype = ac.basetype "
             Return OpenDataTable(sBuilder, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCTSInwardClearingUnAuthorisedListWithSingleAC", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCTSInwardClearingUnAuthorisedListWithSingleAC", gModuleName, True)
         End Try
     End Function
 
@@ -111,7 +111,7 @@ Partial Public Class dClearingTransactions
                 Return 0
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCTSInwardClearingUnAuthorisedCount", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCTSInwardClearingUnAuthorisedCount", gModuleName, True)
         End Try
     End Function
 
@@ -121,7 +121,7 @@ Partial Public Class dClearingTransactions
             sBuilder = " select *  from " & GetCTSInwardClgTableName(workingDate) & " where status=0 and Autotrno=" & AutoTrnNo
             Return OpenDataTable(sBuilder, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCTSInwardClearingRcord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCTSInwardClearingRcord", gModuleName, True)
         End Try
     End Function
 
@@ -136,7 +136,7 @@ Partial Public Class dClearingTransactions
             sBuilder = " select *  from " & GetCTSInwardClgTableName(workingDate) & " where status=1 and DailyAuto =" & pDailyAuto & " and Authodate ='" & GetDateStringForSQL(CDate(workingDate), False) & "'"
             Return OpenDataTable(sBuilder, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCTSInwardClearingRcord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCTSInwardClearingRcord", gModuleName, True)
         End Try
     End Function
 
@@ -155,7 +155,7 @@ Partial Public Class dClearingTransactions
                         & " where Autotrno=" & autoTrnno
             Return ExecuteQuery(sBuilder, True, 180) <> 0
         Catch ex As Exception
-            Throw VSTLError(ex, "PassInwardClearingRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "PassInwardClearingRecord", gModuleName, True)
         End Try
     End Function
 
@@ -172,7 +172,7 @@ Partial Public Class dClearingTransactions
                         & " where Autotrno=" & autoTrnno
             Return ExecuteQuery(sBuilder, True, 180) <> 0
         Catch ex As Exception
-            Throw VSTLError(ex, "RejectInwardClearingRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "RejectInwardClearingRecord", gModuleName, True)
         End Try
     End Function
 
@@ -191,7 +191,7 @@ Partial Public Class dClearingTransactions
                     & " where DailyAuto=" & autoTrnno & " and acno=" & acno & " and serialno=" & chequeNo
             Return ExecuteQuery(sBuilder, True, 180) <> 0
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkRejectedInwardClearingRecordAsNormalEntry", gModuleName, True)
+            Throw LANVOVEXError(ex, "MarkRejectedInwardClearingRecordAsNormalEntry", gModuleName, True)
         End Try
     End Function
 
@@ -209,7 +209,7 @@ Partial Public Class dClearingTransactions
                         & " where DailyAuto =" & autoTrnno & " and Authodate ='" & GetDateStringForSQL(CDate(workingDate), False) & "'"
             Return ExecuteQuery(sBuilder, True, 180) <> 0
         Catch ex As Exception
-            Throw VSTLError(ex, "RejectInwardClearingRecordByDailyAuto", gModuleName, True)
+            Throw LANVOVEXError(ex, "RejectInwardClearingRecordByDailyAuto", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -219,7 +219,7 @@ Partial Public Class dClearingTransactions
         Try
             Return ("ctsiwdetail" & CDate(workingDate).ToString("MMyy"))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCTSInwardClgTableName", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCTSInwardClgTableName", gModuleName, True)
         End Try
     End Function
 
@@ -231,7 +231,7 @@ Partial Public Class dClearingTransactions
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsCTSInwardClgTableExists", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsCTSInwardClgTableExists", gModuleName, True)
         End Try
     End Function
 
@@ -269,7 +269,7 @@ Partial Public Class dClearingTransactions
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsDuplicateBookingEntry", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsDuplicateBookingEntry", gModuleName, True)
         End Try
 
     End Function
@@ -334,7 +334,7 @@ Partial Public Class dClearingTransactions
             Return OpenDataTable(strSQL.ToString, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListOfAcnoByChqno", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListOfAcnoByChqno", gModuleName, True)
         Finally
             strSQL = Nothing
         End Try

@@ -59,7 +59,7 @@ Partial Public Class dClearingTransactions
                 GetListForPosting_Cr = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForPosting_Cr", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForPosting_Cr", gModuleName, True)
         End Try
     End Function
 
@@ -79,7 +79,7 @@ Partial Public Class dClearingTransactions
             GetRecord = rsCold
             rsCold = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -120,7 +120,7 @@ Partial Public Class dClearingTransactions
             InsertUpdateRecord = blnValue
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         Finally
             If Not DRun Is Nothing Then
                 DRun = Nothing
@@ -161,7 +161,7 @@ Partial Public Class dClearingTransactions
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextClgAuto", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNextClgAuto", gModuleName, True)
         Finally
             rsCold = Nothing
         End Try
@@ -211,7 +211,7 @@ Partial Public Class dClearingTransactions
                 Lock_UnLockBankBranch = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "Lock_UnLockBankBranch", gModuleName, True)
+            Throw LANVOVEXError(ex, "Lock_UnLockBankBranch", gModuleName, True)
         Finally
             rsBrMAster = Nothing
             objBranchMaster = Nothing
@@ -267,7 +267,7 @@ Partial Public Class dClearingTransactions
             End If
             Return OpenDataTable(SSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNormalClearingList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNormalClearingList", gModuleName, True)
         End Try
     End Function
 
@@ -287,7 +287,7 @@ Partial Public Class dClearingTransactions
             GetUnAuthorisedListForDayEnd = OpenDataTable(SSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedListForDayEnd", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedListForDayEnd", gModuleName, True)
         End Try
     End Function
 
@@ -318,7 +318,7 @@ Partial Public Class dClearingTransactions
             End If
             Return OpenDataTable(SSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLockTransactionsList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetLockTransactionsList", gModuleName, True)
         End Try
     End Function
 
@@ -365,7 +365,7 @@ Partial Public Class dClearingTransactions
             rsMthTran = OpenDataTable(sqlStr, TableName, True)
             Return rsMthTran
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTransactionListForQry", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetTransactionListForQry", gModuleName, True)
         Finally
             rsMthTran = Nothing
         End Try
@@ -423,7 +423,7 @@ Partial Public Class dClearingTransactions
             objClikHelp = objClikHelp & " order by ct.auto"
             Return OpenDataTable(objClikHelp, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToMarkReturn", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListToMarkReturn", gModuleName, True)
         Finally
             objBranchMaster = Nothing
             rsBrMaster = Nothing

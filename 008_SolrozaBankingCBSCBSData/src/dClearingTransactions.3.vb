@@ -55,7 +55,7 @@ Partial Public Class dClearingTransactions
             GetListToMarkReturnCTS = OpenDataTable(sSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToMarkReturnCTS", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListToMarkReturnCTS", gModuleName, True)
         Finally
             dBr = Nothing
         End Try
@@ -90,7 +90,7 @@ Partial Public Class dClearingTransactions
             GetListToMarkReturnGroup = OpenDataTable(sSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToMarkReturnGroup", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListToMarkReturnGroup", gModuleName, True)
         Finally
             dBr = Nothing
         End Try
@@ -126,7 +126,7 @@ Partial Public Class dClearingTransactions
             GetListToMarkReturnGroupCTS = OpenDataTable(sSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToMarkReturnGroupCTS", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListToMarkReturnGroupCTS", gModuleName, True)
         Finally
             dBr = Nothing
         End Try
@@ -150,7 +150,7 @@ Partial Public Class dClearingTransactions
             sSQL &= " order by ct.auto"
             GetAlreadyReturnMarkedList = OpenDataTable(sSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAlreadyReturnMarkedList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAlreadyReturnMarkedList", gModuleName, True)
         End Try
 
     End Function
@@ -206,7 +206,7 @@ Partial Public Class dClearingTransactions
             GetListForSchdSlip = OpenDataTable(sSQL, "", True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForSchdSlip", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForSchdSlip", gModuleName, True)
         End Try
 
     End Function
@@ -278,7 +278,7 @@ Partial Public Class dClearingTransactions
             GetBank_BranchListForSlipSchd = OpenDataTable(sSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBank_BranchListForSlipSchd", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetBank_BranchListForSlipSchd", gModuleName, True)
         End Try
 
     End Function

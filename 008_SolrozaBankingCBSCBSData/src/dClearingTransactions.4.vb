@@ -130,7 +130,7 @@ Partial Public Class dClearingTransactions
             End If
             Return strSql
         Catch ex As Exception
-            Throw VSTLError(ex, "BuildSqlStringForSchd", gModuleName, True)
+            Throw LANVOVEXError(ex, "BuildSqlStringForSchd", gModuleName, True)
         End Try
     End Function
 
@@ -254,7 +254,7 @@ Partial Public Class dClearingTransactions
 
             Return OpenDataTable(sb.ToString, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToPrepareLots", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListToPrepareLots", gModuleName, True)
         Finally
             sb = Nothing
         End Try
@@ -274,7 +274,7 @@ Partial Public Class dClearingTransactions
             If lgEndAuto > 0 Then strSql = strSql & " and auto<=" & lgEndAuto
             Return OpenDataTable(strSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForMarkingOfLotEntries", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForMarkingOfLotEntries", gModuleName, True)
         End Try
     End Function
 

@@ -84,7 +84,7 @@ Partial Public Class dClearingTransactions
             strSql.Append(" order by ct.code")
             Return Me.OpenDataTable(strSql.ToString, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetClearingStatusListCityWise", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetClearingStatusListCityWise", gModuleName, True)
         Finally
             strSql = Nothing
         End Try
@@ -170,7 +170,7 @@ Partial Public Class dClearingTransactions
             End If
             Return Me.OpenDataTable(strSql.ToString, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetClearingStatusListBrWise", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetClearingStatusListBrWise", gModuleName, True)
         Finally
             strSql = Nothing
         End Try
@@ -190,7 +190,7 @@ Partial Public Class dClearingTransactions
 
             Return Me.OpenDataTable(strSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToChangeClearingType", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListToChangeClearingType", gModuleName, True)
         End Try
     End Function
 #End Region
@@ -210,7 +210,7 @@ Partial Public Class dClearingTransactions
                                       "order by auto"
             Return Me.OpenDataTable(strSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordsToMarkMergeStatus", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordsToMarkMergeStatus", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -228,7 +228,7 @@ Partial Public Class dClearingTransactions
             Me.ExecuteQuery(strSql, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "ReverseMergeStatus", gModuleName, True)
+            Throw LANVOVEXError(ex, "ReverseMergeStatus", gModuleName, True)
         End Try
     End Function
 
@@ -245,7 +245,7 @@ Partial Public Class dClearingTransactions
             Me.ExecuteQuery(strSql, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateMergeStatus", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateMergeStatus", gModuleName, True)
         End Try
     End Function
 #End Region

@@ -99,7 +99,7 @@ Partial Public Class dClearingTransactions
             End If
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateLoanTrnFromReleaseClearing", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateLoanTrnFromReleaseClearing", gModuleName, True)
         Finally
             If ldt IsNot Nothing Then
                 ldt = Nothing
@@ -131,7 +131,7 @@ Partial Public Class dClearingTransactions
             lCount = ExecuteQuery(lSQL, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "RevertBalance_InwdRtn_Deletion", gModuleName, True)
+            Throw LANVOVEXError(ex, "RevertBalance_InwdRtn_Deletion", gModuleName, True)
         End Try
     End Function
     Public Function MarkDeleteStatusInInwardReturn(ByVal pBranchId As Integer, ByVal pDailyAuto As Integer, ByVal pTrnDate As Object) As Boolean
@@ -144,7 +144,7 @@ Partial Public Class dClearingTransactions
             lCount = ExecuteQuery(lQry, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkDeleteStatusInInwardReturn", gModuleName, True)
+            Throw LANVOVEXError(ex, "MarkDeleteStatusInInwardReturn", gModuleName, True)
         End Try
     End Function
     Public Function MarkTransStatus(ByVal pBranchCode As Integer, ByVal pTrnDate As Object, ByVal pAuto As Integer, ByVal pStatus As Short) As Boolean
@@ -155,7 +155,7 @@ Partial Public Class dClearingTransactions
             lCount = ExecuteQuery(lQry, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkTransStatus", gModuleName, True)
+            Throw LANVOVEXError(ex, "MarkTransStatus", gModuleName, True)
         End Try
     End Function
     Public Function MarkStatusFromPosting(ByVal pBranchCode As Integer, ByVal pTrnDate As Object, ByVal pAuto As Integer, ByVal pStatus As Short, ByVal pValueDate As Object, ByVal pValueAuto As Integer) As Boolean
@@ -168,7 +168,7 @@ Partial Public Class dClearingTransactions
             lCount = ExecuteQuery(lQry, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkStatusFromPosting", gModuleName, True)
+            Throw LANVOVEXError(ex, "MarkStatusFromPosting", gModuleName, True)
         End Try
     End Function
 

@@ -97,7 +97,7 @@ Partial Public Class dClearingTransactions
             rsList = OpenDataTable(ssSqlStr, TableName, True)
 
         Catch exp As Exception
-            Throw VSTLError(exp, "GetIndividualListForPosting_Cr", gModuleName, True)
+            Throw LANVOVEXError(exp, "GetIndividualListForPosting_Cr", gModuleName, True)
         Finally
             If Not rsBranch Is Nothing Then
                 rsBranch = Nothing
@@ -123,7 +123,7 @@ Partial Public Class dClearingTransactions
             ' Returns True even when no row matched, because the row count is not checked.
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteDailyTrn_IwdRtn_Vch", gModuleName, True)
+            Throw LANVOVEXError(ex, "DeleteDailyTrn_IwdRtn_Vch", gModuleName, True)
         End Try
     End Function
 
@@ -219,7 +219,7 @@ Partial Public Class dClearingTransactions
             iCount = ExecuteQuery(sSql1, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateBalance", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateBalance", gModuleName, True)
         End Try
     End Function
 
@@ -268,7 +268,7 @@ Partial Public Class dClearingTransactions
             rsList = OpenDataTable(sWhereStr.ToString, TableName, True)
 
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRsToUpdatePost_Cr", gModuleName, True)
+            Throw LANVOVEXError(exp, "GetRsToUpdatePost_Cr", gModuleName, True)
         Finally
             sWhereStr = Nothing
         End Try
@@ -377,7 +377,7 @@ Partial Public Class dClearingTransactions
             ' Returns True whenever no error is raised, even if no account matched.
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateBalanceFromReleaseClearing", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateBalanceFromReleaseClearing", gModuleName, True)
         End Try
     End Function
 
@@ -423,7 +423,7 @@ Partial Public Class dClearingTransactions
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckDataForPosting_Release", gModuleName, True)
+            Throw LANVOVEXError(ex, "CheckDataForPosting_Release", gModuleName, True)
         Finally
             If Not rsTemp Is Nothing Then
                 rsTemp = Nothing

@@ -19,7 +19,7 @@ Public Class dClientQueryMst
             End If
             Return OpenDataTable(strQuery, tablename, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -38,7 +38,7 @@ Public Class dClientQueryMst
             Next
             Return UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     Public Function GetAutoNo() As Integer
@@ -56,7 +56,7 @@ Public Class dClientQueryMst
             dt = OpenDataTable(strSQL, tablename, True)
             GetAutoNo = dt.Rows(0)("Auto")
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAutoNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAutoNo", gModuleName, True)
         End Try
     End Function
     Public Function GetList() As DataTable
@@ -65,7 +65,7 @@ Public Class dClientQueryMst
             strSQL = GetSelectQuery(tablename)
             Return OpenDataTable(strSQL, tablename, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -99,7 +99,7 @@ Public Class dClientQueryMst
             End If
             Return OpenDataTable(strSQL, tablename, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnSolvedList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUnSolvedList", gModuleName, True)
         End Try
     End Function
 
@@ -123,7 +123,7 @@ Public Class dClientQueryMst
 
             Return OpenDataTable(mSQLStr, tablename, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
     

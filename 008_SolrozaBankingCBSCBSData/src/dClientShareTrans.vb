@@ -24,7 +24,7 @@ Public Class dClientShareTrans
             End If
             Return OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -47,7 +47,7 @@ Public Class dClientShareTrans
             Next
             Return UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -66,7 +66,7 @@ Public Class dClientShareTrans
                 Return dtResult.Rows(0)("BatchNo") + 1
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextBatchNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNextBatchNo", gModuleName, True)
         Finally
             dtResult = Nothing
         End Try
@@ -97,7 +97,7 @@ Public Class dClientShareTrans
                 ExecuteQuery(strSQL, True, 180)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextBatchNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNextBatchNo", gModuleName, True)
         Finally
             dtResult = Nothing
         End Try
@@ -121,7 +121,7 @@ Public Class dClientShareTrans
             ExecuteQuery(strsql, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkStockFromPhysicalToDemat", gModuleName, True)
+            Throw LANVOVEXError(ex, "MarkStockFromPhysicalToDemat", gModuleName, True)
         End Try
     End Function
     ''TRANSACTION STATEMENT
@@ -188,7 +188,7 @@ Public Class dClientShareTrans
             strSQL = strSQL & strNext
             Return OpenDataTable(strSQL, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTransactionStatement", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetTransactionStatement", gModuleName, True)
         End Try
     End Function
 
@@ -217,7 +217,7 @@ Public Class dClientShareTransDet
             End If
             Return OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -225,7 +225,7 @@ Public Class dClientShareTransDet
         Try
             Return UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 End Class

@@ -30,7 +30,7 @@ Public Class dCommBranchInWard : Inherits DataCommon
             rs = OpenDataTable(sSql, TableName, True)
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -54,7 +54,7 @@ Public Class dCommBranchInWard : Inherits DataCommon
             Next
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -68,7 +68,7 @@ Public Class dCommBranchInWard : Inherits DataCommon
             rs = OpenDataTable(strsql, TableName, True)
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
     Public Function GetAutoNo() As Integer
@@ -81,7 +81,7 @@ Public Class dCommBranchInWard : Inherits DataCommon
             rs = OpenDataTable(SqlStr, TableName, True)
             GetAutoNo = Val(rs.Rows(0).Item("Auto"))
         Catch ex As Exception
-            Throw VSTLError(ex, "AutoNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "AutoNo", gModuleName, True)
         End Try
     End Function
 
@@ -118,7 +118,7 @@ Public Class dCommBranchInWard : Inherits DataCommon
             rs = OpenDataTable(strsql, TableName, True)
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListAuthorised", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListAuthorised", gModuleName, True)
         End Try
     End Function
     'Commemorative of Branch In Ward for tellers in Authorised Grid
@@ -148,7 +148,7 @@ Public Class dCommBranchInWard : Inherits DataCommon
             rs = OpenDataTable(strsql, TableName, True)
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListAuthorised", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListAuthorised", gModuleName, True)
         End Try
     End Function
 

@@ -21,7 +21,7 @@ Public Class dCommemoCustIsuueTrn : Inherits DataCommon
             rs = OpenDataTable(strsql, TableName, True)
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -35,7 +35,7 @@ Public Class dCommemoCustIsuueTrn : Inherits DataCommon
             rs = OpenDataTable(strsql, TableName, True)
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordDaily", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordDaily", gModuleName, True)
         End Try
     End Function
 
@@ -61,7 +61,7 @@ Public Class dCommemoCustIsuueTrn : Inherits DataCommon
             bOK = UpdateDataTable(dt, True)
             Return bOK
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     Public Function GetUnAuthorisedList(ByVal BranchID As Integer, ByVal TrnDate As Date) As DataTable
@@ -79,7 +79,7 @@ Public Class dCommemoCustIsuueTrn : Inherits DataCommon
             rs = OpenDataTable(strsql, TableName, True)
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedList", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -95,7 +95,7 @@ Public Class dCommemoCustIsuueTrn : Inherits DataCommon
                 Return rs.Rows(0).Item(0)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByDailyAutoNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByDailyAutoNo", gModuleName, True)
         End Try
     End Function
 End Class

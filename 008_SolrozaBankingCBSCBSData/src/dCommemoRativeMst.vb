@@ -26,7 +26,7 @@ Public Class dCommemoRativeMst : Inherits DataCommon
             rs = OpenDataTable(sSql, TableName, True)
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -37,7 +37,7 @@ Public Class dCommemoRativeMst : Inherits DataCommon
         Try
             Return UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     Public Function GetAutoNo() As Integer
@@ -49,7 +49,7 @@ Public Class dCommemoRativeMst : Inherits DataCommon
             rs = OpenDataTable(SqlStr, TableName, True)
             GetAutoNo = Val(rs.Rows(0).Item("Auto"))
         Catch ex As Exception
-            Throw VSTLError(ex, "AutoNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "AutoNo", gModuleName, True)
         End Try
     End Function
     Public Function GetList() As DataTable
@@ -60,7 +60,7 @@ Public Class dCommemoRativeMst : Inherits DataCommon
             rs = OpenDataTable(strsql, TableName, True)
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -74,7 +74,7 @@ Public Class dCommemoRativeMst : Inherits DataCommon
             ExecuteQuery(sSQL, True, 180)
             DeleteRecord = True
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "DeleteRecord", gModuleName, True)
         End Try
     End Function
     Public Function GetRecordCode(ByVal pCode As String, _
@@ -93,7 +93,7 @@ Public Class dCommemoRativeMst : Inherits DataCommon
             rs = OpenDataTable(sSql, TableName, True)
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordCode", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordCode", gModuleName, True)
         End Try
     End Function
     'CommemorativeView
@@ -117,7 +117,7 @@ Public Class dCommemoRativeMst : Inherits DataCommon
             strSQL = strSQL & " ORDER BY cd.BranchCode,c.Currency "
             rsView = OpenDataTable(strSQL, "CommemorativeView", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCommemorativeView", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCommemorativeView", gModuleName, True)
         End Try
         Return rsView
     End Function

@@ -30,7 +30,7 @@ Public Class dCommemoStockDtl : Inherits DataCommon
             rs = OpenDataTable(sSql, TableName, True)
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     Public Function GetRecordTeller(ByVal pCommCode As String, ByVal pBrCode As Integer, ByVal pTeller As Integer, _
@@ -50,7 +50,7 @@ Public Class dCommemoStockDtl : Inherits DataCommon
             rs = OpenDataTable(sSql, TableName, True)
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordTeller", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordTeller", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -70,7 +70,7 @@ Public Class dCommemoStockDtl : Inherits DataCommon
             Next
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     Public Function GetList() As DataTable
@@ -82,7 +82,7 @@ Public Class dCommemoStockDtl : Inherits DataCommon
             rs = OpenDataTable(strsql, TableName, True)
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
     Public Function GetAutoNo() As Integer
@@ -94,7 +94,7 @@ Public Class dCommemoStockDtl : Inherits DataCommon
             rs = OpenDataTable(SqlStr, TableName, True)
             GetAutoNo = Val(rs.Rows(0).Item("Auto"))
         Catch ex As Exception
-            Throw VSTLError(ex, "AutoNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "AutoNo", gModuleName, True)
         End Try
     End Function
 End Class

@@ -25,7 +25,7 @@ Public Class dCommemoStockLost : Inherits DataCommon
             rs = OpenDataTable(sSql, TableName, True)
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -46,7 +46,7 @@ Public Class dCommemoStockLost : Inherits DataCommon
             Next
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -60,7 +60,7 @@ Public Class dCommemoStockLost : Inherits DataCommon
             rs = OpenDataTable(strsql, TableName, True)
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
     Public Function GetAutoNo() As Integer
@@ -72,7 +72,7 @@ Public Class dCommemoStockLost : Inherits DataCommon
             rs = OpenDataTable(SqlStr, TableName, True)
             GetAutoNo = Val(rs.Rows(0).Item("Auto"))
         Catch ex As Exception
-            Throw VSTLError(ex, "AutoNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "AutoNo", gModuleName, True)
         End Try
     End Function
 
@@ -108,7 +108,7 @@ Public Class dCommemoStockLost : Inherits DataCommon
             rs = OpenDataTable(strsql, TableName, True)
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListAuthorised", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListAuthorised", gModuleName, True)
         End Try
     End Function
 

@@ -25,7 +25,7 @@ Public Class dCommemoStockReturn
             Return OpenDataTable(sSql, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
 
     End Function
@@ -50,7 +50,7 @@ Public Class dCommemoStockReturn
             Next
             Return UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
 
         End Try
     End Function
@@ -64,7 +64,7 @@ Public Class dCommemoStockReturn
 
             Return OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
 
     End Function
@@ -83,7 +83,7 @@ Public Class dCommemoStockReturn
             GetAutoNo = Val(rs.Rows(0).Item("Auto"))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "AutoNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "AutoNo", gModuleName, True)
 
         End Try
     End Function
@@ -124,7 +124,7 @@ Public Class dCommemoStockReturn
             rs = OpenDataTable(sSql, TableName, True)
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListAuthorised", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListAuthorised", gModuleName, True)
         End Try
 
     End Function

@@ -23,7 +23,7 @@ Public Class dCurrWiseBranchDtl
             Dim MainTbl As DataTable = OpenDataTable(strQuery, TableName, True)
             Return MainTbl
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 

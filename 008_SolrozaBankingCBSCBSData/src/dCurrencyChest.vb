@@ -29,7 +29,7 @@ Public Class dCurrencyChest
             End If
             Return OpenDataTable(sSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
 
     End Function
@@ -38,7 +38,7 @@ Public Class dCurrencyChest
         Try
             Return UpdateDataTable(rs)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -52,7 +52,7 @@ Public Class dCurrencyChest
             rsTmp = OpenDataTable(sSQL, TableName, True)
             Return CInt(Val(rsTmp.Rows(0).Item("ChestAuto")))
         Catch ex As Exception
-            Throw VSTLError(ex, "AutoNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "AutoNo", gModuleName, True)
         End Try
     End Function
 
@@ -110,7 +110,7 @@ Public Class dCurrencyChestTrans
                 iAuto = iAuto + 1
             Next
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -132,7 +132,7 @@ Public Class dCurrencyChestTrans
             rsTmp = OpenDataTable(sSQL, TableName, True)
             Return CInt(Val(rsTmp.Rows(0).Item("Auto")))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAutoNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAutoNo", gModuleName, True)
         End Try
     End Function
 
@@ -146,7 +146,7 @@ Public Class dCurrencyChestTrans
             SQLstring = "Delete From CurrencyChestTrans where chestAuto = " & bmChestauto & ""
             ExecuteQuery(SQLstring, True, 180)
         Catch ex As Exception
-            Throw VSTLError(ex, "AutoNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "AutoNo", gModuleName, True)
         End Try
     End Sub
 
@@ -223,7 +223,7 @@ Public Class dCurrencyChestTrans
                 ExecuteQuery(SQLstring, True, 180)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "AutoNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "AutoNo", gModuleName, True)
         End Try
     End Sub
 

@@ -27,7 +27,7 @@ Public Class dCurrencyParameters
             sSQL = dbHelper.GetSelectQuery(TableName) & " where UPPER(code) = UPPER('" & Replace(pCode, "'", "''") & "')"
             Return OpenDataTable(sSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
 
     End Function
@@ -36,7 +36,7 @@ Public Class dCurrencyParameters
         Try
             Return UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -48,7 +48,7 @@ Public Class dCurrencyParameters
             sSQL = dbHelper.GetSelectQuery("Currency") & " WHERE " & GetIsNullForSQL() & "(status,0) <> 9 and " & GetIsNullForSQL() & "(islive,0) = 1 Order By NumCode "
             Return OpenDataTable(sSQL, "Currency", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordOrderbyNumCode", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordOrderbyNumCode", gModuleName, True)
         End Try
 
     End Function
@@ -69,7 +69,7 @@ Public Class dCurrencyParameters
                 " where c.Code = '" & Replace(pCurrencyCode, "'", "''") & "') t "
             Return OpenDataTable(sSQL, "Currency", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCurrencyDetailsForOTT", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCurrencyDetailsForOTT", gModuleName, True)
         End Try
 
     End Function
@@ -105,7 +105,7 @@ Public Class dCurrencyParameters
                 ' passed in.
                 Return False
             Catch ex As Exception
-                Throw VSTLError(ex, "GetDataForCrossCurrencyVouchers", gModuleName, True)
+                Throw LANVOVEXError(ex, "GetDataForCrossCurrencyVouchers", gModuleName, True)
             End Try
         Finally
             ' Runs whether the method returns or throws, so the table is always released.
@@ -131,7 +131,7 @@ Public Class dCurrencyParameters
             If IsNothing(vRetValue) Or IsDBNull(vRetValue) Then vRetValue = 0
             Return vRetValue
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSuspenceGLAc", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetSuspenceGLAc", gModuleName, True)
         End Try
 
     End Function
@@ -172,7 +172,7 @@ Public Class dCurrencyParameters
             End If
             Return ExecuteScalar(SQLstring, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "SaveSuspenseEntryDetails", gModuleName, True)
+            Throw LANVOVEXError(ex, "SaveSuspenseEntryDetails", gModuleName, True)
         End Try
     End Function
 #End Region

@@ -24,7 +24,7 @@ Public Class dCurrencyRateParameter
                          "   left outer join FCurrencyRateParameter c on cm.Code = c.Code"
             GetCurrencyRate = OpenDataTable(sql, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCurrencyRate", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCurrencyRate", gModuleName, True)
         End Try
     End Function
 
@@ -167,7 +167,7 @@ Public Class dCurrencyRateParameter
                 End If
             End Using
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateCurrencyRate", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateCurrencyRate", gModuleName, True)
         End Try
     End Function
 
@@ -186,7 +186,7 @@ Public Class dCurrencyRateParameter
                 ValidateRate = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "ValidateRate", gModuleName, True)
+            Throw LANVOVEXError(ex, "ValidateRate", gModuleName, True)
         End Try
     End Function
 End Class

@@ -47,7 +47,7 @@ Public Class dCurrencyRatePatternMapping
             End If
             Return dtMain
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -55,7 +55,7 @@ Public Class dCurrencyRatePatternMapping
         Try
             Return UpdateDataTable(pdtMain)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -67,7 +67,7 @@ Public Class dCurrencyRatePatternMapping
             sMath = "Select distinct Code,Name from FCurrencyRatePattern where isnull(status,0)  = 0"
             GetPatternData = OpenDataTable(sMath, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBranchWiseCashier", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetBranchWiseCashier", gModuleName, True)
         End Try
     End Function
 
@@ -76,7 +76,7 @@ Public Class dCurrencyRatePatternMapping
             Dim strQuery As String = "select Distinct code from Cashier where Branchcode=" & pBranchCode & ""
             GetCashierData = OpenDataTable(strQuery, "Cashier", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCashierData", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCashierData", gModuleName, True)
         End Try
     End Function
 End Class

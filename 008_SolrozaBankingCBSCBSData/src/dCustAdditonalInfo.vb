@@ -18,7 +18,7 @@ Public Class dCustAdditonalInfo
             Dim dt As DataTable = OpenDataTable(sQuery, TableName, True)
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -29,7 +29,7 @@ Public Class dCustAdditonalInfo
             Return UpdateDataTable(dt, True)
         Catch ex As Exception
             res = False
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
 
     End Function

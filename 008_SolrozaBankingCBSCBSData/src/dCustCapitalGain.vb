@@ -25,7 +25,7 @@ Public Class dCustCapitalGain : Inherits DataCommon
 			Dim sQuery As String = dbHelper.GetSelectQuery(TableName) & " where Auto = " & pAuto
 		GetRecord = OpenDataTable(sQuery, TableName, True)
 		Catch excp As Exception
-			Throw VSTLError(excp, "GetRecord", gModuleName, True)
+			Throw LANVOVEXError(excp, "GetRecord", gModuleName, True)
 		End Try
 
 	End Function
@@ -48,7 +48,7 @@ Public Class dCustCapitalGain : Inherits DataCommon
 			Next
 			Return UpdateDataTable(dt, True)
 		Catch excp As Exception
-			Throw VSTLError(excp, "InsertUpdateRecord", gModuleName, True)
+			Throw LANVOVEXError(excp, "InsertUpdateRecord", gModuleName, True)
 		End Try
 
 	End Function

@@ -28,7 +28,7 @@ Public Class dCustCellDetails : Inherits DataCommon
             If sQuery.Trim = "" Then sQuery = dbHelper.GetSelectQuery(TableName) & " where CustId = " & CustId & " and UPPER(CellNo)= UPPER('" & Replace(CellNo, "'", "''") & "') "
             GetRecord = OpenDataTable(sQuery, TableName, True)
         Catch excp As Exception
-            Throw VSTLError(excp, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetRecord", gModuleName, True)
         End Try
 
     End Function
@@ -40,7 +40,7 @@ Public Class dCustCellDetails : Inherits DataCommon
         Try
             InsertUpdateRecord = UpdateDataTable(dt, True)
         Catch excp As Exception
-            Throw VSTLError(excp, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(excp, "InsertUpdateRecord", gModuleName, True)
         End Try
 
     End Function
@@ -55,7 +55,7 @@ Public Class dCustCellDetails : Inherits DataCommon
 
             Return OpenDataTable(sSQL, TableName, True)
         Catch excp As Exception
-            Throw VSTLError(excp, "GetList", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetList", gModuleName, True)
         End Try
 
     End Function
@@ -67,7 +67,7 @@ Public Class dCustCellDetails : Inherits DataCommon
             ' Removes every mobile number of the customer. Zero rows is not an error.
             ExecuteQuery(" Delete From CustCellDetails Where Custid = " & iCustomerNo, True, 180)
         Catch excp As Exception
-            Throw VSTLError(excp, "DeleteRecordFromCustomerNo", gModuleName, True)
+            Throw LANVOVEXError(excp, "DeleteRecordFromCustomerNo", gModuleName, True)
         End Try
 
     End Function

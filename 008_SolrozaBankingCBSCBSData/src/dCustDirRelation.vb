@@ -24,7 +24,7 @@ Public Class dCustDirRelation
             GetRecord = OpenDataTable(mQuery, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -42,7 +42,7 @@ Public Class dCustDirRelation
             Next
             InsertUpdateRecord = UpdateDataTable(rs)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -56,7 +56,7 @@ Public Class dCustDirRelation
             rs = OpenDataTable(mQuery, TableName)
             GetAutoNo = Val(rs.Rows(0)("Auto"))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAutoNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetAutoNo", gModuleName)
         Finally
             rs = Nothing
         End Try
@@ -70,7 +70,7 @@ Public Class dCustDirRelation
                                         " where branchcode = " & mBranchcode & " and " & GetIsNullForSQL() & "(status,0) <> 9 "
             GetList = OpenDataTable(mQuery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
     Function GetListByCustNo(ByVal mCustNo As Integer) As DataTable
@@ -86,7 +86,7 @@ Public Class dCustDirRelation
                             " and r.Custno =  " & mCustNo
             GetListByCustNo = OpenDataTable(mQuery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByCustNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetListByCustNo", gModuleName)
         End Try
     End Function
 
@@ -119,7 +119,7 @@ Public Class dCustDirRelation
                 ExecuteQuery(rQuery)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateCustomerDirectorStatus", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateCustomerDirectorStatus", gModuleName)
         End Try
     End Function
 

@@ -27,7 +27,7 @@ Public Class dCustNetBankLimits
            End If
            Return OpenDataTable(mQuery, "CustNetBankLimits")
        Catch ex As Exception
-           Throw VSTLError(ex, "GetRecord", g_modName)
+           Throw LANVOVEXError(ex, "GetRecord", g_modName)
        End Try
    End Function
 #End Region
@@ -40,7 +40,7 @@ Public Class dCustNetBankLimits
        Try
            Return UpdateDataTable(dt)
        Catch ex As Exception
-           Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+           Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
        End Try
    End Function
 #End Region
@@ -54,7 +54,7 @@ Public Class dCustNetBankLimits
 
            Return OpenDataTable(mQuery)
        Catch ex As Exception
-           Throw VSTLError(ex, "GetList()", g_modName)
+           Throw LANVOVEXError(ex, "GetList()", g_modName)
        End Try
    End Function
 
@@ -76,7 +76,7 @@ Public Class dCustNetBankLimits
            rs = Nothing
            Return mBaseType
        Catch ex As Exception
-           Throw VSTLError(ex, "GetNextBaseType()", g_modName)
+           Throw LANVOVEXError(ex, "GetNextBaseType()", g_modName)
        End Try
    End Function
 #End Region

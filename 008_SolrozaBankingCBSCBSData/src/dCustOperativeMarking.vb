@@ -18,7 +18,7 @@ Public Class dCustOperativeMarking : Inherits DataCommon
             strSQL = dbHelper.GetSelectQuery(TableName) & " where Auto = " & pAutoNo
             GetRecord = OpenDataTable(strSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -36,7 +36,7 @@ Public Class dCustOperativeMarking : Inherits DataCommon
             Next
             InsertUpdateRecord = UpdateDataTable(dt)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -53,7 +53,7 @@ Public Class dCustOperativeMarking : Inherits DataCommon
 
             Return blnReturn
         Catch ex As Exception
-            Throw VSTLError(ex, "IsMarkingReqeustExist", gModuleName)
+            Throw LANVOVEXError(ex, "IsMarkingReqeustExist", gModuleName)
         End Try
     End Function
 
@@ -96,7 +96,7 @@ Public Class dCustOperativeMarking : Inherits DataCommon
 
             GetListForAutho = OpenDataTable(strSQL, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAutho", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForAutho", gModuleName)
         Finally
             objBranchMaster = Nothing
             If Not dt Is Nothing Then

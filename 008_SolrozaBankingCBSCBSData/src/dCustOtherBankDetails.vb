@@ -27,7 +27,7 @@ Public Class dCustOtherBankDetails
             Return OpenDataTable(strSQL, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -38,7 +38,7 @@ Public Class dCustOtherBankDetails
         Try
             Return UpdateDataTable(dt)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -51,7 +51,7 @@ Public Class dCustOtherBankDetails
             ExecuteQuery(strSQL)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "PassRecord", gModuleName)
+            Throw LANVOVEXError(ex, "PassRecord", gModuleName)
         End Try
 
     End Function
@@ -65,7 +65,7 @@ Public Class dCustOtherBankDetails
             ExecuteQuery(strSQL)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "RejectRecord", gModuleName)
+            Throw LANVOVEXError(ex, "RejectRecord", gModuleName)
         End Try
     End Function
 
@@ -78,7 +78,7 @@ Public Class dCustOtherBankDetails
             ExecuteQuery(strSQL)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteRecord", gModuleName)
+            Throw LANVOVEXError(ex, "DeleteRecord", gModuleName)
         End Try
     End Function
 

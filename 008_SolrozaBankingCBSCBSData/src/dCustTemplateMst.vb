@@ -23,7 +23,7 @@ Public Class dCustTemplateMst
             Return OpenDataTable(strSQL, TableName, True)
 
         Catch Exp As Exception
-            Throw VSTLError(Exp, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(Exp, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -46,7 +46,7 @@ Public Class dCustTemplateMst
             Next
             Return UpdateDataTable(rs, True)
         Catch Exp As Exception
-            Throw VSTLError(Exp, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(Exp, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -63,7 +63,7 @@ Public Class dCustTemplateMst
             GetAutoNo = Val(dt.Rows(0).Item("TemplateID"))
 
         Catch Exp As Exception
-            Throw VSTLError(Exp, "AutoNo", gModuleName, True)
+            Throw LANVOVEXError(Exp, "AutoNo", gModuleName, True)
         End Try
     End Function
 
@@ -78,7 +78,7 @@ Public Class dCustTemplateMst
             Return OpenDataTable(strSQL, TableName, True)
 
         Catch Exp As Exception
-            Throw VSTLError(Exp, "GetList", gModuleName, True)
+            Throw LANVOVEXError(Exp, "GetList", gModuleName, True)
         End Try
     End Function
 

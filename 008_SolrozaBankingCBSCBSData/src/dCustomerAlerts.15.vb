@@ -491,7 +491,7 @@ Partial Public Class dCustomerAlerts
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateSignatAccountFromCustomer", g_modName, True)
+            Throw LANVOVEXError(ex, "UpdateSignatAccountFromCustomer", g_modName, True)
         End Try
 
     End Function

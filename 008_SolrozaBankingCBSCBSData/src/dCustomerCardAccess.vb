@@ -17,7 +17,7 @@ Public Class dCustomerCardAccess : Inherits DataCommon
 
             Return OpenDataTable(mSQLString, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -27,7 +27,7 @@ Public Class dCustomerCardAccess : Inherits DataCommon
 
             Return OpenDataTable(mSQLString, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByNewCardReqAuto", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByNewCardReqAuto", gModuleName, True)
         End Try
     End Function
 
@@ -41,7 +41,7 @@ Public Class dCustomerCardAccess : Inherits DataCommon
 
             Return UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -59,7 +59,7 @@ Public Class dCustomerCardAccess : Inherits DataCommon
 
             Return OpenDataTable(mSQLString, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthorisation", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForAuthorisation", gModuleName, True)
         End Try
     End Function
 
@@ -79,7 +79,7 @@ Public Class dCustomerCardAccess : Inherits DataCommon
 
             Return OpenDataTable(mSQLString, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForFileGenerate", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForFileGenerate", gModuleName, True)
         End Try
     End Function
 
@@ -96,7 +96,7 @@ Public Class dCustomerCardAccess : Inherits DataCommon
 
             Return mValue
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCorrectionBatchId", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCorrectionBatchId", gModuleName, True)
         End Try
     End Function
 End Class

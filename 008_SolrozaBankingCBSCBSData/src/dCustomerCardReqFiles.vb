@@ -14,7 +14,7 @@ Public Class dCustomerCardReqFiles : Inherits DataCommon
 
             Return OpenDataTable(mSQLString, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -66,7 +66,7 @@ Public Class dCustomerCardReqFiles : Inherits DataCommon
 
             Return UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -95,7 +95,7 @@ Public Class dCustomerCardReqFiles : Inherits DataCommon
                 Return CInt(mValue) + 1
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextFileSequence", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNextFileSequence", gModuleName, True)
         End Try
     End Function
 
@@ -161,7 +161,7 @@ Public Class dCustomerCardReqFiles : Inherits DataCommon
             End If
             Return str
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLimitDetailsList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetLimitDetailsList", gModuleName, True)
         End Try
     End Function
 

@@ -19,7 +19,7 @@ Public Class dCustomerCardRequest
             Return (OpenDataTable(strSql, TableName, True))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
 
     End Function
@@ -36,7 +36,7 @@ Public Class dCustomerCardRequest
             Return (OpenDataTable(strSql, TableName, True))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForCardStatusChange", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordForCardStatusChange", gModuleName, True)
         End Try
 
     End Function
@@ -53,7 +53,7 @@ Public Class dCustomerCardRequest
             Return (OpenDataTable(strSql, TableName, True))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByResponseAuto", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByResponseAuto", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -73,7 +73,7 @@ Public Class dCustomerCardRequest
             Return UpdateDataTable(dt, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
 
     End Function
@@ -96,7 +96,7 @@ Public Class dCustomerCardRequest
             Return (OpenDataTable(sql, TableName, True))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthorisation", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForAuthorisation", gModuleName, True)
         End Try
     End Function
 
@@ -161,7 +161,7 @@ Public Class dCustomerCardRequest
             GetListForFileGenerate = OpenDataTable(strSql, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForFileGenerate", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForFileGenerate", gModuleName, True)
         End Try
     End Function
 
@@ -208,7 +208,7 @@ Public Class dCustomerCardRequest
             Return (OpenDataTable(strSql, TableName, True))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForStatusChangeFile", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForStatusChangeFile", gModuleName, True)
         End Try
 
     End Function
@@ -220,7 +220,7 @@ Public Class dCustomerCardRequest
             Return (OpenDataTable(sql, TableName, True))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTableFieldList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetTableFieldList", gModuleName, True)
         End Try
 
     End Function
@@ -267,7 +267,7 @@ Public Class dCustomerCardRequest
             Return IIf(intCount > 0, True, False)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsRequestPending", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsRequestPending", gModuleName, True)
         End Try
     End Function
 
@@ -293,7 +293,7 @@ Public Class dCustomerCardRequest
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsStatusChangeRequestPending", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsStatusChangeRequestPending", gModuleName, True)
         End Try
 
     End Function
@@ -320,7 +320,7 @@ Public Class dCustomerCardRequest
             If Not objResult Is Nothing AndAlso Not IsDBNull(objResult) Then Return objResult
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetExistingCardNumber", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetExistingCardNumber", gModuleName, True)
         End Try
     End Function
 
@@ -341,7 +341,7 @@ Public Class dCustomerCardRequest
             If Not objResult Is Nothing AndAlso Not IsDBNull(objResult) Then Return objResult
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetExistingPrimaryCardNumberForCustomer", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetExistingPrimaryCardNumberForCustomer", gModuleName, True)
         End Try
     End Function
 
@@ -362,7 +362,7 @@ Public Class dCustomerCardRequest
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsParentApplicationExist", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsParentApplicationExist", gModuleName, True)
         End Try
 
     End Function
@@ -379,7 +379,7 @@ Public Class dCustomerCardRequest
             Return (OpenDataTable(strSql, "", True))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByAcNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListByAcNo", gModuleName, True)
         End Try
     End Function
 
@@ -395,7 +395,7 @@ Public Class dCustomerCardRequest
             Dim objResult As Object = ExecuteScalar("select max(cast(right(cast(CardNumber as varchar),7) as int)) from customercardrequest", True)
             Return Val(objResult & "") + 1
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextCardNumber", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNextCardNumber", gModuleName, True)
         End Try
     End Function
 
@@ -430,7 +430,7 @@ Public Class dCustomerCardRequest
             GetListAllFieldsFileGenerate = OpenDataTable(strSql, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListAllFieldsFileGenerate", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListAllFieldsFileGenerate", gModuleName, True)
         End Try
     End Function
 
@@ -469,7 +469,7 @@ Public Class dCustomerCardRequest
                 Catch eR As Exception
                 End Try
             End If
-            Throw VSTLError(ex, "UpdateReqRespCards", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateReqRespCards", gModuleName, True)
         Finally
             ' Runs on success and failure alike; the connection is closed here, not by the
             ' caller.

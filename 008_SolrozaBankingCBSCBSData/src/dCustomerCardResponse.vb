@@ -11,7 +11,7 @@ Public Class dCustomerCardResponse : Inherits DataCommon
 
             Return OpenDataTable(mSQLString, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -28,7 +28,7 @@ Public Class dCustomerCardResponse : Inherits DataCommon
 
             Return UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -51,7 +51,7 @@ Public Class dCustomerCardResponse : Inherits DataCommon
 
             Return OpenDataTable(mSQLString, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthorisation", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForAuthorisation", gModuleName, True)
         End Try
     End Function
 
@@ -70,7 +70,7 @@ Public Class dCustomerCardResponse : Inherits DataCommon
             If mDt.Rows.Count > 0 Then Return True
             Return False
         Catch ex As Exception
-            Throw VSTLError(ex, "IsDuplicateCardNumber", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsDuplicateCardNumber", gModuleName, True)
         End Try
 
     End Function

@@ -1,7 +1,7 @@
 Imports Solroza.Banking.CBS.Enums
 ''' <summary>
 ''' Data access for CustomerCards and the per-customer and per-account activation dates in
-''' CustAlertActivationDetails. Errors in the query methods are wrapped by VSTLError with
+''' CustAlertActivationDetails. Errors in the query methods are wrapped by LANVOVEXError with
 ''' gModuleName.
 ''' </summary>
 Public Class dCustomerCards
@@ -22,7 +22,7 @@ Public Class dCustomerCards
             lQuery = lQuery & " order by reqauto"
             Return OpenDataTable(lQuery, TableName)
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(Ex, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef dt As DataTable) As Boolean
@@ -31,7 +31,7 @@ Public Class dCustomerCards
             ' changed rows.
             Return UpdateDataTable(dt)
         Catch Ex As Exception
-            Throw VSTLError(Ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(Ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     Public Function GetValidAcNoListByCardNo(ByVal pCardNo As Decimal) As DataTable
@@ -41,7 +41,7 @@ Public Class dCustomerCards
             lQuery = "Select C.AcNo, A.BaseType, A.Name,customernumber From CustomerCards c, Accounts a where c.CardNumber = " & pCardNo & " and a.acno=c.acno and a.status<>9 "
             Return OpenDataTable(lQuery, TableName)
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetAcNoListByCardNo", gModuleName)
+            Throw LANVOVEXError(Ex, "GetAcNoListByCardNo", gModuleName)
         End Try
     End Function
     Public Function GetCardNoListByCustNo(ByVal pCustNo As Integer) As DataTable
@@ -52,7 +52,7 @@ Public Class dCustomerCards
             lQuery = "Select c.CardNumber,c.AcNo,c.EmbossLine1,c.ExpiryDate,c.CardProdStatus  From CustomerCards c, Accounts a where c.acno=a.acno and a.status<>9 and c.CustNo = " & pCustNo
             Return OpenDataTable(lQuery, TableName)
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetAcNoListByCardNo", gModuleName)
+            Throw LANVOVEXError(Ex, "GetAcNoListByCardNo", gModuleName)
         End Try
     End Function
     Public Function UpdateStatusByCardNumber(ByVal pCardNo As Decimal, ByVal pSpr As Integer, ByVal pAuthoNode As Integer, ByVal pStatus As EnumClass.CardProductionStatus) As Boolean
@@ -78,7 +78,7 @@ Public Class dCustomerCards
             Return True
 
         Catch Ex As Exception
-            Throw VSTLError(Ex, "UpdateStatusByCardNumber", gModuleName)
+            Throw LANVOVEXError(Ex, "UpdateStatusByCardNumber", gModuleName)
         End Try
     End Function
     Public Function GetValidCardNoListByAcNo(ByVal pAcNo As Long) As DataTable
@@ -89,7 +89,7 @@ Public Class dCustomerCards
             lQuery = "Select CardNumber From CustomerCards where AcNo = " & pAcNo & " and CardProdStatus Not in (2,3,4) "
             Return OpenDataTable(lQuery, TableName)
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetAcNoListByCardNo", gModuleName)
+            Throw LANVOVEXError(Ex, "GetAcNoListByCardNo", gModuleName)
         End Try
     End Function
     Public Function UpdateCardNumberForCardAccess(ByVal pNewCardReqAuto As Integer, ByVal pCardNumber As Decimal) As Boolean
@@ -100,7 +100,7 @@ Public Class dCustomerCards
             ExecuteQuery(lQuery)
             Return True
         Catch Ex As Exception
-            Throw VSTLError(Ex, "UpdateCardNumberForCardAccess", gModuleName)
+            Throw LANVOVEXError(Ex, "UpdateCardNumberForCardAccess", gModuleName)
         End Try
     End Function
     Public Function GetCustomerCardDetailForEmailStatment(ByVal pAcNo As Long) As DataTable
@@ -110,7 +110,7 @@ Public Class dCustomerCards
             lQuery = dbHelper.GetSelectQuery(TableName) & " Where AcNo = " & pAcNo & " And CardProdStatus = 100 And " & GetIsNullForSQL & "(ParentApllNumber, 0) = 0 "
             Return OpenDataTable(lQuery, TableName)
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetCustomerCardDetailForEmailStatment", gModuleName)
+            Throw LANVOVEXError(Ex, "GetCustomerCardDetailForEmailStatment", gModuleName)
         End Try
     End Function
     Public Function GetCustomerCardDetailForATM(ByVal pAcNo As Long, ByVal pCardNumber As Long) As DataTable
@@ -134,7 +134,7 @@ Public Class dCustomerCards
             End If
             Return OpenDataTable(lQuery, TableName)
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetCustomerCardDetailForEmailStatment", gModuleName)
+            Throw LANVOVEXError(Ex, "GetCustomerCardDetailForEmailStatment", gModuleName)
         End Try
     End Function
     Public Function GetCustomerAddressForCreditCard(ByVal pBranchCode As Integer, ByVal pFromAc As Double, ByVal pToAc As Double, ByVal pCloseInd As Short) As DataTable
@@ -149,7 +149,7 @@ Public Class dCustomerCards
                         " Order By A.AcNo "
             Return OpenDataTable(mQuery, TableName)
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetCustomerAddressListForPartyStmt", gModuleName)
+            Throw LANVOVEXError(Ex, "GetCustomerAddressListForPartyStmt", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -585,7 +585,7 @@ Public Class dCustomerCards
             Return Val(mValue & "")
 
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetAccountNetBankStatus", gModuleName)
+            Throw LANVOVEXError(Ex, "GetAccountNetBankStatus", gModuleName)
         End Try
 
     End Function
@@ -597,7 +597,7 @@ Public Class dCustomerCards
             lQuery = dbHelper.GetSelectQuery(TableName) & " Where CustNo = " & pAcNo & " And CardProdStatus = 100 And " & GetIsNullForSQL & "(CardCategory, 0) = 1 "
             Return OpenDataTable(lQuery, TableName)
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetCustomerCardDetailForEmailStatment", gModuleName)
+            Throw LANVOVEXError(Ex, "GetCustomerCardDetailForEmailStatment", gModuleName)
         End Try
     End Function
     Public Function UpdateStatusByAccountNumber(ByVal pAcNo As Decimal, ByVal pSpr As Integer, ByVal pAuthoNode As Integer, ByVal pStatus As EnumClass.CardProductionStatus) As Boolean
@@ -617,7 +617,7 @@ Public Class dCustomerCards
             Return True
 
         Catch Ex As Exception
-            Throw VSTLError(Ex, "UpdateStatusByAccountNumber", gModuleName)
+            Throw LANVOVEXError(Ex, "UpdateStatusByAccountNumber", gModuleName)
         End Try
 
     End Function
@@ -631,7 +631,7 @@ Public Class dCustomerCards
                      " From CustomerCards c,Accounts a Where c.acno=a.acno and a.status<>9 and c.CardNumber = " & pCardNumber & " "
             Return OpenDataTable(lQuery, TableName)
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetAccountsAssociatedwithCard", gModuleName)
+            Throw LANVOVEXError(Ex, "GetAccountsAssociatedwithCard", gModuleName)
         End Try
     End Function
     Public Function GetCardsAssociatedwithCustomer(ByVal pCustNo As Long) As DataTable
@@ -644,7 +644,7 @@ Public Class dCustomerCards
                      " From CustomerCards c,Accounts a Where c.acno=a.acno and a.status<>9 and c.Custno = " & pCustNo & " "
             Return OpenDataTable(lQuery, TableName)
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetCardsAssociatedwithCustomer", gModuleName)
+            Throw LANVOVEXError(Ex, "GetCardsAssociatedwithCustomer", gModuleName)
         End Try
     End Function
     Public Function GetAccountsAssociatedWithCustomer(ByVal pCustNo As Long, ByVal pCardNumber As Decimal) As DataTable
@@ -680,7 +680,7 @@ Public Class dCustomerCards
             dtMem.Merge(dtAssoAc)
             GetAccountsAssociatedWithCustomer = dtMem
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetAccountsAssociatedWithCustomer", gModuleName)
+            Throw LANVOVEXError(Ex, "GetAccountsAssociatedWithCustomer", gModuleName)
         End Try
     End Function
 

@@ -29,7 +29,7 @@ Public Class dCustomerChangeHistory
             Return OpenDataTable(sQuery, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -66,7 +66,7 @@ Public Class dCustomerChangeHistory
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
 
         End Try
     End Function
@@ -79,7 +79,7 @@ Public Class dCustomerChangeHistory
 
             Return OpenDataTable(sqlStr, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthorisation", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForAuthorisation", gModuleName, True)
         End Try
     End Function
 End Class

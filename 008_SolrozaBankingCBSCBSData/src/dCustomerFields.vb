@@ -14,7 +14,7 @@ Public Class dCustomerFields
             End If
             Return OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
@@ -32,7 +32,7 @@ Public Class dCustomerFields
             Next
             Return UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     Public Function GetAutoNo() As Integer
@@ -45,7 +45,7 @@ Public Class dCustomerFields
             rs1 = OpenDataTable(sSql, TableName, True)
             Return Val(rs1.Rows(0).Item("code"))
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "AutoNo", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "AutoNo", gModuleName, True)
         End Try
     End Function
     Public Function GetList() As DataTable
@@ -54,7 +54,7 @@ Public Class dCustomerFields
             sSql = dbHelper.GetSelectQuery(TableName)
             Return OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetList", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 End Class

@@ -19,7 +19,7 @@ Public Class dCustomerGroupMaster : Inherits DataCommon
             End If
             Return OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -39,7 +39,7 @@ Public Class dCustomerGroupMaster : Inherits DataCommon
             Next
             Return UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -52,7 +52,7 @@ Public Class dCustomerGroupMaster : Inherits DataCommon
             ExecuteQuery(strSQL, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateCmdByExc", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateCmdByExc", gModuleName, True)
         End Try
     End Function
 
@@ -62,7 +62,7 @@ Public Class dCustomerGroupMaster : Inherits DataCommon
             strSQL = dbHelper.GetSelectQuery(TableName)
             Return OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 
@@ -96,7 +96,7 @@ Public Class dCustomerGroupMaster : Inherits DataCommon
             sQuery = sQuery & " ORDER BY C.Code "
             Return OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCustListByGroupID", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCustListByGroupID", gModuleName, True)
         End Try
     End Function
 
@@ -131,7 +131,7 @@ Public Class dCustomerGroupMaster : Inherits DataCommon
             sQuery = sQuery & " ORDER BY C.Code "
             Return OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCustListByGroupID", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCustListByGroupID", gModuleName, True)
         End Try
     End Function
     Private Function ValidateCodeList(ByVal pCodes As String) As String
@@ -211,7 +211,7 @@ Public Class dCustomerGroupMaster : Inherits DataCommon
             End If
             Return OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCustDetailsByGroupID", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCustDetailsByGroupID", gModuleName, True)
         End Try
     End Function
 
@@ -250,7 +250,7 @@ Public Class dCustomerGroupMaster : Inherits DataCommon
 
             Return OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCustReportByGroupID", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCustReportByGroupID", gModuleName, True)
         End Try
     End Function
 
@@ -270,7 +270,7 @@ Public Class dCustomerGroupMaster : Inherits DataCommon
             strsql = strsql & " order by a.acno"
             Return OpenDataTable(strsql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCustomerAddressListForPartyStmt", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCustomerAddressListForPartyStmt", gModuleName, True)
         End Try
     End Function
 
@@ -291,7 +291,7 @@ Public Class dCustomerGroupMaster : Inherits DataCommon
                       & " and " & GetIsNullForSQL() & "(l.status,0)<>9 group by a.acno order by a.acno "
             Return OpenDataTable(strsql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForPartyStatement", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForPartyStatement", gModuleName, True)
         End Try
     End Function
     Public Function GetIntRateDetailsForPartyStmt(ByVal pBranchId As Int32, ByVal pCustIds As String, ByVal pWorkingDate As Date, ByVal pFromDate As Date, ByVal pToDate As Date, ByVal pRateType As Enums.EnumClass.InterestRateTypeEnum) As DataTable
@@ -304,7 +304,7 @@ Public Class dCustomerGroupMaster : Inherits DataCommon
                        pCustIds & ") and '" & GetDateStringForSQL(pWorkingDate, False) & "' between i.startingdate and i.endingdate  and i.ratetype=" & pRateType
             Return OpenDataTable(strsql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetIntRateDetailsForPartyStmt", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetIntRateDetailsForPartyStmt", gModuleName, True)
         End Try
     End Function
 
@@ -477,7 +477,7 @@ Public Class dCustomerGroupMaster : Inherits DataCommon
             strCommTable = OpenDataTable(ssql, TableName, True)
             Return strCommTable
         Catch ex As Exception
-            Throw VSTLError(ex, "GetStatementListForMultipleAc", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetStatementListForMultipleAc", gModuleName, True)
         Finally
             If DBType = Enums.EnumClass.DataBaseTypeEnum.Access Then
                 cnClose()
@@ -503,7 +503,7 @@ Public Class dCustomerGroupMaster : Inherits DataCommon
             Exit Function
         Catch ex As Exception
             GetNextCode = 0
-            Throw VSTLError(ex, "GetNextCode", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNextCode", gModuleName, True)
         Finally
             dT = Nothing
         End Try
@@ -519,7 +519,7 @@ Public Class dCustomerGroupMaster : Inherits DataCommon
             DeleteGroup = True
         Catch ex As Exception
             DeleteGroup = False
-            Throw VSTLError(ex, "DeleteGroup", gModuleName, True)
+            Throw LANVOVEXError(ex, "DeleteGroup", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -547,7 +547,7 @@ Public Class dCustomerGroupMaster : Inherits DataCommon
             GetCustGroupIDByAcNo = nGrpIDByAcNo
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCustGroupIDByAcNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCustGroupIDByAcNo", gModuleName, True)
         End Try
     End Function
 
@@ -574,7 +574,7 @@ Public Class dCustomerGroupMaster : Inherits DataCommon
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTotalUsedLimit", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetTotalUsedLimit", gModuleName, True)
 
         End Try
     End Function
@@ -590,7 +590,7 @@ Public Class dCustomerGroupMaster : Inherits DataCommon
 
             Return OpenDataTable(strsql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCustomerGroupCode", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCustomerGroupCode", gModuleName, True)
         End Try
     End Function
 

@@ -21,7 +21,7 @@ Public Class dCustomerInsolventHistory
             End If
             GetRecord = OpenDataTable(sQuery, TableName, True)
         Catch oExcp As Exception
-            Throw VSTLError(oExcp, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(oExcp, "GetRecord", gModuleName, True)
 
         End Try
     End Function
@@ -41,7 +41,7 @@ Public Class dCustomerInsolventHistory
             Next
             InsertUpdateRecord = UpdateDataTable(dt, True)
         Catch oExcp As Exception
-            Throw VSTLError(oExcp, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(oExcp, "InsertUpdateRecord", gModuleName, True)
 
         End Try
     End Function
@@ -80,7 +80,7 @@ Public Class dCustomerInsolventHistory
             dtResult = OpenDataTable(sQuery, TableName, True)
             Return dtResult
         Catch oExcp As Exception
-            Throw VSTLError(oExcp, "GetListForInsolventEntryAuthorisation", gModuleName, True)
+            Throw LANVOVEXError(oExcp, "GetListForInsolventEntryAuthorisation", gModuleName, True)
 
         End Try
     End Function
@@ -94,7 +94,7 @@ Public Class dCustomerInsolventHistory
             dtResult = OpenDataTable(sQuery, TableName, True)
             Return dtResult
         Catch oExcp As Exception
-            Throw VSTLError(oExcp, "GetAuthorityToOperateListForAutho", gModuleName, True)
+            Throw LANVOVEXError(oExcp, "GetAuthorityToOperateListForAutho", gModuleName, True)
 
         End Try
     End Function
@@ -109,7 +109,7 @@ Public Class dCustomerInsolventHistory
             dtResult = OpenDataTable(sQuery, TableName, True)
             Return dtResult
         Catch oExcp As Exception
-            Throw VSTLError(oExcp, "GetRecordForAuthorityByCustNo", gModuleName, True)
+            Throw LANVOVEXError(oExcp, "GetRecordForAuthorityByCustNo", gModuleName, True)
 
         End Try
     End Function

@@ -21,7 +21,7 @@ Public Class dCustomerInwardChqTrn
             End If
             GetRecord = OpenDataTable(sQuery, TableName, True)
         Catch oExcp As Exception
-            Throw VSTLError(oExcp, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(oExcp, "GetRecord", gModuleName, True)
 
         End Try
     End Function
@@ -42,7 +42,7 @@ Public Class dCustomerInwardChqTrn
             Next
             InsertUpdateRecord = UpdateDataTable(dt, True)
         Catch oExcp As Exception
-            Throw VSTLError(oExcp, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(oExcp, "InsertUpdateRecord", gModuleName, True)
 
         End Try
     End Function
@@ -54,7 +54,7 @@ Public Class dCustomerInwardChqTrn
             sQuery = "select a.auto,a.acno,b.name,a.pages,a.series,a.startno,a.noofbooks,u.alphacode,a.branchcode,a.dispatchthru,a.dispatchregno from CustomerInwardChqTrn a,accounts b,users u where a.authorised=0 and  " & GetIsNullForSQL() & "(a.status,0)<>9 and a.acno=b.acno and u.code=a.operator and UPPER(a.entryfrom)='HO' order by a.auto"
             Return OpenDataTable(sQuery, TableName, True)
         Catch oExcp As Exception
-            Throw VSTLError(oExcp, "GetListForDespatchAuthoFORHO", gModuleName, True)
+            Throw LANVOVEXError(oExcp, "GetListForDespatchAuthoFORHO", gModuleName, True)
 
         End Try
     End Function
@@ -98,7 +98,7 @@ Public Class dCustomerInwardChqTrn
             dtResult = OpenDataTable(sQuery, TableName, True)
             Return dtResult
         Catch oExcp As Exception
-            Throw VSTLError(oExcp, "GetListForCustomerDespatchAuthoForBr_Teller", gModuleName, True)
+            Throw LANVOVEXError(oExcp, "GetListForCustomerDespatchAuthoForBr_Teller", gModuleName, True)
 
         End Try
     End Function
@@ -138,7 +138,7 @@ Public Class dCustomerInwardChqTrn
             dtResult = OpenDataTable(sQuery, TableName, True)
             Return dtResult
         Catch oExcp As Exception
-            Throw VSTLError(oExcp, "GetListForCustomerDespatchAuthoForBrIssue", gModuleName, True)
+            Throw LANVOVEXError(oExcp, "GetListForCustomerDespatchAuthoForBrIssue", gModuleName, True)
 
         End Try
     End Function
@@ -162,7 +162,7 @@ Public Class dCustomerInwardChqTrn
                 If Val(oDataTable.Rows(0)(0) & "") > 0 Then GetUnAuthorisedListForDayEnd = Val(oDataTable.Rows(0)(0) & "")
             End If
         Catch oExcp As Exception
-            Throw VSTLError(oExcp, "GetUnAuthorisedListForDayEnd", gModuleName, True)
+            Throw LANVOVEXError(oExcp, "GetUnAuthorisedListForDayEnd", gModuleName, True)
 
         End Try
     End Function
@@ -175,7 +175,7 @@ Public Class dCustomerInwardChqTrn
             pSQLStr = "delete from customerinwardchqtrn where branchcode=" & pBranchId & " and acno=" & pAcno & " and UPPER(series)='" & pSeries.ToUpper.Replace("'", "''") & "' and pages=" & pPages & " and startno=" & pStartNo & " and authorised=1 and " & GetIsNullForSQL() & "(status,0)=0"
             ExecuteQuery(pSQLStr, True, 180)
         Catch oExcp As Exception
-            Throw VSTLError(oExcp, "DeleteChequeBookAuthorised", gModuleName, True)
+            Throw LANVOVEXError(oExcp, "DeleteChequeBookAuthorised", gModuleName, True)
 
         End Try
     End Function
@@ -201,7 +201,7 @@ Public Class dCustomerInwardChqTrn
                 IsChequebookRecordUnauthorised = False
             End If
         Catch oExcp As Exception
-            Throw VSTLError(oExcp, "IsChequebookRecordUnauthorised", gModuleName, True)
+            Throw LANVOVEXError(oExcp, "IsChequebookRecordUnauthorised", gModuleName, True)
         Finally
             pResult = Nothing
         End Try

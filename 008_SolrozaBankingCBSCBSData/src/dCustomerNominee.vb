@@ -23,7 +23,7 @@ Public Class dCustomerNominee
 
             GetList = OpenDataTable(sQuery, TableName, True)
         Catch oExcp As Exception
-            Throw VSTLError(oExcp, "GetList", gModuleName, True)
+            Throw LANVOVEXError(oExcp, "GetList", gModuleName, True)
 
         End Try
     End Function
@@ -35,7 +35,7 @@ Public Class dCustomerNominee
             End If
             GetRecord = OpenDataTable(sQuery, TableName, True)
         Catch oExcp As Exception
-            Throw VSTLError(oExcp, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(oExcp, "GetRecord", gModuleName, True)
 
         End Try
     End Function
@@ -55,7 +55,7 @@ Public Class dCustomerNominee
             Next
             InsertUpdateRecord = UpdateDataTable(dt, True)
         Catch oExcp As Exception
-            Throw VSTLError(oExcp, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(oExcp, "InsertUpdateRecord", gModuleName, True)
 
         End Try
     End Function
@@ -73,7 +73,7 @@ Public Class dCustomerNominee
             End If
             ExecuteQuery(pSQLString, True, 180)
         Catch oExcp As Exception
-            Throw VSTLError(oExcp, "RemoveContents", gModuleName, True)
+            Throw LANVOVEXError(oExcp, "RemoveContents", gModuleName, True)
 
         End Try
     End Function
@@ -87,7 +87,7 @@ Public Class dCustomerNominee
             ExecuteQuery(pSQLString, True, 180)
 
         Catch oExcp As Exception
-            Throw VSTLError(oExcp, "UpdateNomineeCustNo", gModuleName, True)
+            Throw LANVOVEXError(oExcp, "UpdateNomineeCustNo", gModuleName, True)
 
         End Try
     End Function

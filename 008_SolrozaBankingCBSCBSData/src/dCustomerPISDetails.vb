@@ -12,7 +12,7 @@ Public Class dCustomerPISDetails
             Dim pSQLString As String = dbHelper.GetSelectQuery(TableName) & " where CustNo = " & pCustomerNo
             GetRecord = OpenDataTable(pSQLString, TableName, True)
         Catch oExcp As Exception
-            Throw VSTLError(oExcp, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(oExcp, "GetRecord", gModuleName, True)
 
         End Try
     End Function
@@ -35,7 +35,7 @@ Public Class dCustomerPISDetails
             Next
             Return flgUpdate
         Catch oExcp As Exception
-            Throw VSTLError(oExcp, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(oExcp, "InsertUpdateRecord", gModuleName, True)
 
         End Try
     End Function
@@ -45,7 +45,7 @@ Public Class dCustomerPISDetails
             Dim pSQLString As String = dbHelper.GetSelectQuery(TableName) & " Order By CustNo"
             GetList = OpenDataTable(pSQLString, TableName, True)
         Catch oExcp As Exception
-            Throw VSTLError(oExcp, "GetList", gModuleName, True)
+            Throw LANVOVEXError(oExcp, "GetList", gModuleName, True)
 
         End Try
     End Function
@@ -79,7 +79,7 @@ Public Class dCustomerPISDetails
             pNextValue = Left(pCustomerName.Trim, 1) & (pDigit + 1).ToString("0000000")
             Return pNextValue
         Catch oExcp As Exception
-            Throw VSTLError(oExcp, "GetNextNriOcbCode", gModuleName, True)
+            Throw LANVOVEXError(oExcp, "GetNextNriOcbCode", gModuleName, True)
 
         End Try
     End Function

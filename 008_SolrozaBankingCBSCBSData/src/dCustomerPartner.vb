@@ -23,7 +23,7 @@ Public Class dCustomerPartner
             sQuery = sQuery & " Order By PartnerNo"
             GetList = OpenDataTable(sQuery, TableName, True)
         Catch oExcp As Exception
-            Throw VSTLError(oExcp, "GetList", gModuleName, True)
+            Throw LANVOVEXError(oExcp, "GetList", gModuleName, True)
 
         End Try
     End Function
@@ -33,7 +33,7 @@ Public Class dCustomerPartner
             pSQLString = "select * from partnerentry where PartnerNo=" & lgPartnerNo
             GetRecord = OpenDataTable(pSQLString, TableName, True)
         Catch oExcp As Exception
-            Throw VSTLError(oExcp, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(oExcp, "GetRecord", gModuleName, True)
 
         End Try
     End Function
@@ -51,7 +51,7 @@ Public Class dCustomerPartner
             Next
             InsertUpdateRecord = UpdateDataTable(dt, True)
         Catch oExcp As Exception
-            Throw VSTLError(oExcp, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(oExcp, "InsertUpdateRecord", gModuleName, True)
 
         End Try
     End Function

@@ -36,7 +36,7 @@ Public Class dCustomerSecurityData
             GetRecord = OpenDataTable(strQuery, dt, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -54,7 +54,7 @@ Public Class dCustomerSecurityData
             InsertUpdateRecord = UpdateDataTable(dt, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -78,7 +78,7 @@ Public Class dCustomerSecurityData
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextSerialNumber", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNextSerialNumber", gModuleName, True)
         End Try
     End Function
 
@@ -95,7 +95,7 @@ Public Class dCustomerSecurityData
             GetList = OpenDataTable(sSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
     '*******************************************************************
@@ -112,7 +112,7 @@ Public Class dCustomerSecurityData
             GetList_SerialNo = OpenDataTable(sSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList_SerialNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList_SerialNo", gModuleName, True)
         End Try
     End Function
 
@@ -139,7 +139,7 @@ Public Class dCustomerSecurityData
             GetSecurityDataListForDisplay = OpenDataTable(sSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSecurityDataListForDisplay", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetSecurityDataListForDisplay", gModuleName, True)
         End Try
     End Function
     '*******************************************************************
@@ -158,7 +158,7 @@ Public Class dCustomerSecurityData
             GetSecurityDataListForDisplayForAdd = OpenDataTable(sSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSecurityDataListForDisplayForAdd", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetSecurityDataListForDisplayForAdd", gModuleName, True)
         End Try
     End Function
 
@@ -197,7 +197,7 @@ Public Class dCustomerSecurityData
             GetSecurityDataList = OpenDataTable(sSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSecurityDataList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetSecurityDataList", gModuleName, True)
         End Try
     End Function
 
@@ -214,7 +214,7 @@ Public Class dCustomerSecurityData
 
             GetSecurityDataListForLien = OpenDataTable(sSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSecurityDataList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetSecurityDataList", gModuleName, True)
         End Try
     End Function
 
@@ -234,7 +234,7 @@ Public Class dCustomerSecurityData
             GetSecurityDataListForDisplayForBG = OpenDataTable(sSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSecurityDataListForDisplayForBG", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetSecurityDataListForDisplayForBG", gModuleName, True)
         End Try
     End Function
 

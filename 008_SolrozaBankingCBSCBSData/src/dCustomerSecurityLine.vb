@@ -29,7 +29,7 @@ Public Class dCustomerSecurityLine
             Return OpenDataTable(sSelect, dt, TableName)
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetRecord", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     '------------------------------------------------------------------------------
@@ -56,7 +56,7 @@ Public Class dCustomerSecurityLine
             '3. Save the data
             Return UpdateDataTable(dt)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetRecord", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -74,7 +74,7 @@ Public Class dCustomerSecurityLine
             dt = Nothing
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetNextSecCrLineNo", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetNextSecCrLineNo", gModuleName)
         End Try
     End Function
     Public Function GetListByCustNo(ByVal lngCustNo As Integer) As DataTable
@@ -82,7 +82,7 @@ Public Class dCustomerSecurityLine
             Dim sSelect As String = "select custno from customersecurityline where custno=" & lngCustNo
             Return OpenDataTable(sSelect, TableName)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetListByCustNo", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetListByCustNo", gModuleName)
         End Try
 
     End Function
@@ -110,7 +110,7 @@ Public Class dCustomerSecurityLine
             '---------------------------------------------------------
             dt = Nothing
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "FoundInPool", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "FoundInPool", gModuleName)
         End Try
         Return ft
     End Function
@@ -133,7 +133,7 @@ Public Class dCustomerSecurityLine
             '---------------------------------------------------------
             DeleteFromDummyTables = True
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "DeleteFromDummyTables", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "DeleteFromDummyTables", gModuleName)
         End Try
     End Function
     Public Function GetListForModify(ByVal lngCustNo As Integer) As DataTable
@@ -150,7 +150,7 @@ Public Class dCustomerSecurityLine
                                 " order by cs.securitycrlineno"
             Return OpenDataTable(sSelect, TableName)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetListForModify", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetListForModify", gModuleName)
         End Try
     End Function
     Public Function Pass( _
@@ -196,7 +196,7 @@ Public Class dCustomerSecurityLine
             End If
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "Pass", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "Pass", gModuleName)
         Finally
             cInsurance = Nothing
             crLimit = Nothing
@@ -273,7 +273,7 @@ Public Class dCustomerSecurityLine
             sdNatures = Nothing
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "Reject", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "Reject", gModuleName)
         End Try
     End Function
     Public Function GetAvailableDrawingPower(ByVal lgCustNo As Integer, ByVal vWorkingdate As Date) As Decimal
@@ -295,7 +295,7 @@ Public Class dCustomerSecurityLine
             End If
             Return 0
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetAvailableDrawingPower", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetAvailableDrawingPower", gModuleName)
         End Try
 
     End Function
@@ -310,7 +310,7 @@ Public Class dCustomerSecurityLine
                         " order by securitycrlineno"
             Return OpenDataTable(SelectSQL, TableName)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetListForUpdatingFromLimit", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetListForUpdatingFromLimit", gModuleName)
         End Try
     End Function
     Public Function GetDistSecurityLstForChgReg(ByVal lgCustNo As Integer) As DataTable
@@ -323,7 +323,7 @@ Public Class dCustomerSecurityLine
                                     & " and sn.code=c.securitycode"
             Return OpenDataTable(sSelect, TableName)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetDistSecurityLstForChgReg", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetDistSecurityLstForChgReg", gModuleName)
         End Try
     End Function
     Public Function GetListToUpdateSecChgReg(ByVal lgCustNo As Integer, ByVal intSecCode As Short, _
@@ -342,7 +342,7 @@ Public Class dCustomerSecurityLine
             End If
             Return OpenDataTable(sSelect, TableName)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetListToUpdateSecChgReg", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetListToUpdateSecChgReg", gModuleName)
         End Try
     End Function
 End Class

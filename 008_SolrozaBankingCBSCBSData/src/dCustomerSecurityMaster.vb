@@ -28,7 +28,7 @@ Public Class dCustomerSecurityMaster
 
 
         Catch eX As Exception
-            Throw VSTLError(eX, "GetRecord", gModuleName)
+            Throw LANVOVEXError(eX, "GetRecord", gModuleName)
         End Try
     End Function
 #End Region
@@ -56,7 +56,7 @@ Public Class dCustomerSecurityMaster
             Return UpdateDataTable(dt)
 
         Catch eX As Exception
-            Throw VSTLError(eX, "GetRecord", gModuleName)
+            Throw LANVOVEXError(eX, "GetRecord", gModuleName)
         End Try
 
     End Function
@@ -83,7 +83,7 @@ Public Class dCustomerSecurityMaster
                 dt = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextSecCrLineNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetNextSecCrLineNo", gModuleName)
         End Try
     End Function
 #End Region
@@ -119,7 +119,7 @@ Public Class dCustomerSecurityMaster
             dt = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAvailableDrawingPower", gModuleName)
+            Throw LANVOVEXError(ex, "GetAvailableDrawingPower", gModuleName)
         End Try
     End Function
 #End Region
@@ -137,7 +137,7 @@ Public Class dCustomerSecurityMaster
 
             Return OpenDataTable(strSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDistSecurityLstForChgReg", gModuleName)
+            Throw LANVOVEXError(ex, "GetDistSecurityLstForChgReg", gModuleName)
         End Try
     End Function
 #End Region
@@ -155,7 +155,7 @@ Public Class dCustomerSecurityMaster
             Return OpenDataTable(strSQL, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByCustNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetListByCustNo", gModuleName)
         End Try
     End Function
 #End Region
@@ -230,7 +230,7 @@ Public Class dCustomerSecurityMaster
             Return UpdateDataTable(dt)
 
         Catch eX As Exception
-            Throw VSTLError(eX, "UpdateUsedAmtForCustNo", gModuleName)
+            Throw LANVOVEXError(eX, "UpdateUsedAmtForCustNo", gModuleName)
         End Try
 
 
@@ -257,7 +257,7 @@ Public Class dCustomerSecurityMaster
             " order by cs.securitycrlineno"
             Return OpenDataTable(strSql, TableName)
         Catch eX As Exception
-            Throw VSTLError(eX, "GetListForModify", gModuleName)
+            Throw LANVOVEXError(eX, "GetListForModify", gModuleName)
         End Try
     End Function
 #End Region
@@ -278,7 +278,7 @@ Public Class dCustomerSecurityMaster
             Return OpenDataTable(strSql, dt, TableName)
 
         Catch eX As Exception
-            Throw VSTLError(eX, "GetListForUpdatingFromLimit", gModuleName)
+            Throw LANVOVEXError(eX, "GetListForUpdatingFromLimit", gModuleName)
         End Try
     End Function
 #End Region
@@ -300,7 +300,7 @@ Public Class dCustomerSecurityMaster
 
             Return OpenDataTable(strSQL, TableName)
         Catch eX As Exception
-            Throw VSTLError(eX, "GetListToUpdateSecChgReg", gModuleName)
+            Throw LANVOVEXError(eX, "GetListToUpdateSecChgReg", gModuleName)
         End Try
     End Function
 #End Region

@@ -28,7 +28,7 @@ Public Class dCustomerSharesDetails
             Return dt
 
         Catch eX As Exception
-            Throw VSTLError(eX, "GetRecord", gModuleName)
+            Throw LANVOVEXError(eX, "GetRecord", gModuleName)
         End Try
     End Function
 #End Region
@@ -39,7 +39,7 @@ Public Class dCustomerSharesDetails
         Try
             Return UpdateDataTable(dt)
         Catch eX As Exception
-            Throw VSTLError(eX, "GetRecord", gModuleName)
+            Throw LANVOVEXError(eX, "GetRecord", gModuleName)
         End Try
 
     End Function
@@ -81,7 +81,7 @@ Public Class dCustomerSharesDetails
             Return dt
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcListForDPCalculation", gModuleName)
+            Throw LANVOVEXError(ex, "GetAcListForDPCalculation", gModuleName)
         End Try
 
     End Function

@@ -36,7 +36,7 @@ Public Class dCustomerSignatures
             dt = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "AlreadyExists", gModuleName)
+            Throw LANVOVEXError(ex, "AlreadyExists", gModuleName)
         Finally
             blnUseSignServer = False
         End Try
@@ -61,7 +61,7 @@ Public Class dCustomerSignatures
 
 
         Catch eX As Exception
-            Throw VSTLError(eX, "GetRecord", gModuleName)
+            Throw LANVOVEXError(eX, "GetRecord", gModuleName)
         Finally
             blnUseSignServer = False
         End Try
@@ -75,7 +75,7 @@ Public Class dCustomerSignatures
             blnUseSignServer = True
             Return UpdateDataTable(dt)
         Catch eX As Exception
-            Throw VSTLError(eX, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(eX, "InsertUpdateRecord", gModuleName)
         Finally
             blnUseSignServer = False
         End Try
@@ -95,7 +95,7 @@ Public Class dCustomerSignatures
             strSql = "update customersignatures set authorised=1,supervisor='" & pSpr & "',AuthoNode=" & pAuthoNode & " where custno=" & pCustNo
             ExecuteQuery(strSql, , 180)
         Catch ex As Exception
-            Throw VSTLError(ex, "Pass", gModuleName)
+            Throw LANVOVEXError(ex, "Pass", gModuleName)
         Finally
             blnUseSignServer = False
         End Try
@@ -144,7 +144,7 @@ Public Class dCustomerSignatures
                 IsPhotoSignUnAuthorised = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsPhotoSignUnAuthorised", gModuleName)
+            Throw LANVOVEXError(ex, "IsPhotoSignUnAuthorised", gModuleName)
         Finally
             blnUseSignServer = False
         End Try
@@ -169,7 +169,7 @@ Public Class dCustomerSignatures
                 IsSignatoriesPhotoSignUnAuthorised = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsSignatoriesPhotoSignUnAuthorised", gModuleName)
+            Throw LANVOVEXError(ex, "IsSignatoriesPhotoSignUnAuthorised", gModuleName)
         Finally
             blnUseSignServer = False
         End Try

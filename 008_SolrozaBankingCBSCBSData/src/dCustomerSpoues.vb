@@ -26,7 +26,7 @@ Public Class dCustomerSpoues
             End If
             GetRecord = OpenDataTable(strSQL, dt, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef dt As DataTable) As Boolean
@@ -48,7 +48,7 @@ Public Class dCustomerSpoues
             Next
             InsertUpdateRecord = UpdateDataTable(dt)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     Function GetNextSpouseValue(ByRef strTableName As String) As Integer
@@ -62,7 +62,7 @@ Public Class dCustomerSpoues
                 GetNextSpouseValue = 1
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextSpouseValue", gModuleName)
+            Throw LANVOVEXError(ex, "GetNextSpouseValue", gModuleName)
         End Try
     End Function
 
@@ -83,7 +83,7 @@ Public Class dCustomerSpoues
 
             GetListForAuthorisation = OpenDataTable(sbQueryStr.ToString, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthorisation", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForAuthorisation", gModuleName)
         Finally
             sbQueryStr = Nothing
             oCulture = Nothing
@@ -108,7 +108,7 @@ Public Class dCustomerSpoues
             End If
             Return False
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthorisation", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForAuthorisation", gModuleName)
         End Try
     End Function
 
@@ -121,7 +121,7 @@ Public Class dCustomerSpoues
             dt = OpenDataTable(strSQL, TableName)
             GetNextSpCode = dt.Rows(0).Item(0)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextAutoNo", "DataCommon")
+            Throw LANVOVEXError(ex, "GetNextAutoNo", "DataCommon")
         Finally
             dt = Nothing
         End Try

@@ -26,7 +26,7 @@ Public Class dCustomerTypeControl
 
             GetRecord = OpenDataTable(strSQL, dt, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef dt As DataTable) As Boolean
@@ -43,7 +43,7 @@ Public Class dCustomerTypeControl
             Next
             InsertUpdateRecord = UpdateDataTable(dt)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function GetNextCustType() As Int16
@@ -57,7 +57,7 @@ Public Class dCustomerTypeControl
             End If
             dTable = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextCustType", gModuleName)
+            Throw LANVOVEXError(ex, "GetNextCustType", gModuleName)
         End Try
     End Function
     Public Function GetList(ByVal intBaseType As Enums.EnumClass.CustomerTypesEnum, ByVal pBranchCode As Integer) As DataTable
@@ -71,7 +71,7 @@ Public Class dCustomerTypeControl
             strSQL = strSQL & " order by customertype"
             GetList = OpenDataTable(strSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
     Public Function SeriesDuplicateCheck(ByVal lgSeriesFrom As Int32, ByRef intRtnCustType As Short, ByRef strRtnDescr As String) As Boolean
@@ -92,7 +92,7 @@ Public Class dCustomerTypeControl
             End If
             dt = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "SeriesDuplicateCheck", gModuleName)
+            Throw LANVOVEXError(ex, "SeriesDuplicateCheck", gModuleName)
         End Try
     End Function
     Public Function DuplicateDescription(ByVal strDescr As String) As Boolean
@@ -111,7 +111,7 @@ Public Class dCustomerTypeControl
                 DuplicateDescription = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "DuplicateDescription", gModuleName)
+            Throw LANVOVEXError(ex, "DuplicateDescription", gModuleName)
         Finally
             dTable = Nothing
         End Try
@@ -128,7 +128,7 @@ Public Class dCustomerTypeControl
             dt = OpenDataTable(strSQL, TableName)
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForModify", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForModify", gModuleName)
         End Try
     End Function
 
@@ -146,7 +146,7 @@ Public Class dCustomerTypeControl
             Return False
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForModify", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForModify", gModuleName)
         End Try
 
     End Function
@@ -158,7 +158,7 @@ Public Class dCustomerTypeControl
             " and " & GetIsNullForSQL() & "(isactive,0)=1 order by basetype,customertype"
             GetCustomerTypeList = OpenDataTable(strSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCustomerTypeList", gModuleName)
+            Throw LANVOVEXError(ex, "GetCustomerTypeList", gModuleName)
         End Try
     End Function
 
@@ -181,7 +181,7 @@ Public Class dCustomerTypeControl
 
             CheckDuplicateIsForMobile = False
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckDuplicateIsForMobile", gModuleName)
+            Throw LANVOVEXError(ex, "CheckDuplicateIsForMobile", gModuleName)
         End Try
     End Function
 
@@ -206,7 +206,7 @@ Public Class dCustomerTypeControl
                 getDesc = ""
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "getDesc", gModuleName)
+            Throw LANVOVEXError(ex, "getDesc", gModuleName)
         End Try
     End Function
 
@@ -227,7 +227,7 @@ Public Class dCustomerTypeControl
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "isCheckDigitReq", gModuleName)
+            Throw LANVOVEXError(ex, "isCheckDigitReq", gModuleName)
         Finally
 
         End Try
@@ -248,7 +248,7 @@ Public Class dCustomerTypeControl
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsCustomerTypeHUF", gModuleName)
+            Throw LANVOVEXError(ex, "IsCustomerTypeHUF", gModuleName)
         Finally
 
         End Try
@@ -271,7 +271,7 @@ Public Class dCustomerTypeControl
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsCustomerHUF", gModuleName)
+            Throw LANVOVEXError(ex, "IsCustomerHUF", gModuleName)
         Finally
 
         End Try

@@ -16,7 +16,7 @@ Partial Public Class dDCBTdStatement ' CLASS FOR DCB TERM DEPOSITE TABLE
     ''' <summary>
     ''' Builds report 11169 for the codes in mActype, split into six overdue buckets: option 1
     ''' by account type, 2 by purpose, 3 by priority sector. mUptomonth must hold at least six
-    ''' thresholds, otherwise the index error surfaces through VSTLError. Each threshold is read
+    ''' thresholds, otherwise the index error surfaces through LANVOVEXError. Each threshold is read
     ''' with Val, so non-numeric text counts as 0 and "6m" as 6. Buckets two to six take values
     ''' above the previous threshold up to and including their own. With thresholds
     ''' 1,3,6,12,24,36 the third bucket holds 4 to 6, and anything above 36 is in no bucket.
@@ -56,7 +56,7 @@ Partial Public Class dDCBTdStatement ' CLASS FOR DCB TERM DEPOSITE TABLE
         End If
 
         Try
-            ' Built inside the Try so a malformed list is reported through VSTLError before
+            ' Built inside the Try so a malformed list is reported through LANVOVEXError before
             ' any query text is assembled.
             Dim strCodes As String = BuildCodeList(mActype)
             If mRptOption = 1 Then
@@ -309,10 +309,10 @@ Partial Public Class dDCBTdStatement ' CLASS FOR DCB TERM DEPOSITE TABLE
                 Return Nothing
             End If
         Catch ex As Exception
-            ' Every failure leaves through VSTLError with this method's name and g_modName,
+            ' Every failure leaves through LANVOVEXError with this method's name and g_modName,
             ' including a bad code list, a short threshold array or a database error. The
-            ' caller sees whatever exception VSTLError builds, not the original.
-            Throw VSTLError(ex, "getAcTypePurposePriority", g_modName, True)
+            ' caller sees whatever exception LANVOVEXError builds, not the original.
+            Throw LANVOVEXError(ex, "getAcTypePurposePriority", g_modName, True)
         End Try
     End Function
 
@@ -320,7 +320,7 @@ Partial Public Class dDCBTdStatement ' CLASS FOR DCB TERM DEPOSITE TABLE
     ''' Turns the caller's comma-separated code list into the text placed inside both queries'
     ''' IN (...) clauses. Each item must be a whole number or a single-quoted string. Anything
     ''' else throws ArgumentException, including the empty item produced by an empty list or a
-    ''' trailing comma, and the caller's Catch passes it on through VSTLError.
+    ''' trailing comma, and the caller's Catch passes it on through LANVOVEXError.
     ''' </summary>
     Private Function BuildCodeList(ByVal codes As String) As String
         Dim items As New System.Collections.Generic.List(Of String)

@@ -542,7 +542,7 @@ Partial Public Class dDCBTdStatement
         Catch ex As Exception
             ' Any failure is wrapped with the function name and rethrown, so the caller never
             ' receives a partly bound report.
-            Throw VSTLError(ex, "GetDCBLoanStatement", g_modName, True)
+            Throw LANVOVEXError(ex, "GetDCBLoanStatement", g_modName, True)
         End Try
 
     End Function

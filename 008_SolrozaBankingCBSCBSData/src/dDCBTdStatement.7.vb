@@ -88,7 +88,7 @@ Partial Public Class dDCBTdStatement
 
             CreateTable = True
         Catch ex As Exception
-            Throw VSTLError(ex, "CreateTable", g_modName, True)
+            Throw LANVOVEXError(ex, "CreateTable", g_modName, True)
         End Try
         Return CreateTable
     End Function
@@ -283,7 +283,7 @@ Partial Public Class dDCBTdStatement
                 GetStatementBothSide = clsReport.m_Report
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetStatementBothSide", g_modName, True)
+            Throw LANVOVEXError(ex, "GetStatementBothSide", g_modName, True)
         Finally
             DropTableExist("Statement", True)
             DropTableExist("StatDepo", True)
@@ -499,7 +499,7 @@ Partial Public Class dDCBTdStatement
             rsTmp = OpenDataTable(sSql, "", True)
             Return rsTmp
         Catch ex As Exception
-            Throw VSTLError(ex, "getDepositMapping", g_modName, True)
+            Throw LANVOVEXError(ex, "getDepositMapping", g_modName, True)
         End Try
     End Function
 
@@ -519,7 +519,7 @@ Partial Public Class dDCBTdStatement
             rsTmp = OpenDataTable(sSql, "", True)
             Return rsTmp
         Catch ex As Exception
-            Throw VSTLError(ex, "getDepMap", g_modName, True)
+            Throw LANVOVEXError(ex, "getDepMap", g_modName, True)
         End Try
     End Function
     Public Function getDepReportDtl() As DataTable
@@ -530,7 +530,7 @@ Partial Public Class dDCBTdStatement
             rsTmp = OpenDataTable(sSql, "", True)
             Return rsTmp
         Catch ex As Exception
-            Throw VSTLError(ex, "getDepReportDtl", g_modName, True)
+            Throw LANVOVEXError(ex, "getDepReportDtl", g_modName, True)
         End Try
     End Function
     ''' <summary>
@@ -552,7 +552,7 @@ Partial Public Class dDCBTdStatement
             Next
             UpdateNewDeposit = True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateNewDeposit", g_modName, True)
+            Throw LANVOVEXError(ex, "UpdateNewDeposit", g_modName, True)
         End Try
     End Function
 #End Region

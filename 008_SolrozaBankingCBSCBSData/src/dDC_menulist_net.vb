@@ -92,7 +92,7 @@ Public Class dDC_menulist_net
             rs.AcceptChanges()
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAllMenus", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAllMenus", gModuleName, True)
         End Try
     End Function
 
@@ -101,7 +101,7 @@ Public Class dDC_menulist_net
         Try
             Return OpenDataTable("SELECT * FROM DC_menulist_net WHERE Code=" & MenuID, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMenu", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetMenu", gModuleName, True)
         End Try
     End Function
     Function GetMenuByParentID(ByVal ParentCode As Long) As DataTable
@@ -109,7 +109,7 @@ Public Class dDC_menulist_net
             ' Returns only the direct children of the given code, not deeper descendants.
             Return OpenDataTable("SELECT * FROM DC_menulist_net WHERE ParentCode=" & ParentCode, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMenu", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetMenu", gModuleName, True)
         End Try
     End Function
     Function IsFunctionAllow(ByVal pUserLvl As Short, ByVal pProgId As Integer) As Boolean
@@ -129,7 +129,7 @@ Public Class dDC_menulist_net
                 IsFunctionAllow = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsFunctionAllow", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsFunctionAllow", gModuleName, True)
 
         End Try
     End Function
@@ -142,7 +142,7 @@ Public Class dDC_menulist_net
             rs = OpenDataTable(sSql, TableName, True)
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRsForMenuEn_Disable", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRsForMenuEn_Disable", gModuleName, True)
         End Try
     End Function
 
@@ -159,7 +159,7 @@ Public Class dDC_menulist_net
             End If
             Return OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -178,7 +178,7 @@ Public Class dDC_menulist_net
             Next
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 

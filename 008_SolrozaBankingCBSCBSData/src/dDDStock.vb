@@ -29,7 +29,7 @@ Public Class dDDStock
 
             Return OpenDataTable(qry, dt, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
 
         End Try
     End Function
@@ -38,7 +38,7 @@ Public Class dDDStock
         Try
             Return UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -59,7 +59,7 @@ Public Class dDDStock
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -135,7 +135,7 @@ Public Class dDDStock
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateVoucherForDepositInterest", gModuleName, True)
+            Throw LANVOVEXError(ex, "GenerateVoucherForDepositInterest", gModuleName, True)
         Finally
             ' Both connections are closed on success and on failure.
             oSourceConnection.Close()

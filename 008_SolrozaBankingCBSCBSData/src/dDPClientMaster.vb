@@ -22,7 +22,7 @@ Public Class dDPClientMaster
             Dim sQuery As String = String.Format("SELECT " & GetFieldNames(TableName) & " FROM {0} WHERE Auto={1} AND  " & GetIsNullForSQL() & "(Status,0) <> 9 ", TableName, AutoNo)
             rs = OpenDataTable(sQuery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
         Return rs
     End Function
@@ -34,7 +34,7 @@ Public Class dDPClientMaster
             Dim sQuery As String = String.Format("SELECT " & GetFieldNames(TableName) & " FROM {0} WHERE DPID='{1}' AND ClientID={2} AND  " & GetIsNullForSQL() & "(Status,0) <> 9 ", TableName, Replace(DPID.Trim.ToUpper, "'", "''"), ClientID)
             rs = OpenDataTable(sQuery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
         Return rs
     End Function
@@ -45,7 +45,7 @@ Public Class dDPClientMaster
             Dim sQuery As String = "SELECT " + GetFieldNames(TableName) + " FROM DPClientMaster WHERE ClientID=" + CStr(pClientID) + " AND " + GetIsNullForSQL() & "(Status,0) <> 9 "
             rs = OpenDataTable(sQuery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByClientId", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByClientId", gModuleName)
         End Try
         Return rs
     End Function
@@ -56,7 +56,7 @@ Public Class dDPClientMaster
             Dim sQuery As String = "SELECT " + GetFieldNames(TableName) + " FROM DPClientMaster WHERE CustNo=" + CStr(pCustNo) + " AND " + GetIsNullForSQL() & "(Status,0) <> 9 "
             rs = OpenDataTable(sQuery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByCustNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByCustNo", gModuleName)
         End Try
         Return rs
     End Function
@@ -81,7 +81,7 @@ Public Class dDPClientMaster
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByCustID", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByCustID", gModuleName)
         End Try
     End Function
 
@@ -104,7 +104,7 @@ Public Class dDPClientMaster
                 bExists = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
         Return bExists
     End Function
@@ -135,7 +135,7 @@ Public Class dDPClientMaster
             bSuccess = UpdateDataTable(dt)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
         Return bSuccess
     End Function
@@ -154,7 +154,7 @@ Public Class dDPClientMaster
                 Return CLng(oValue)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAutoNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetAutoNo", gModuleName)
         End Try
     End Function
 
@@ -174,7 +174,7 @@ Public Class dDPClientMaster
                 bSuccess = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDPIDClienID", gModuleName)
+            Throw LANVOVEXError(ex, "GetDPIDClienID", gModuleName)
         End Try
         Return bSuccess
     End Function
@@ -211,7 +211,7 @@ Public Class dDPClientMaster
 
             rs = OpenDataTable(sQuery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedEntryList", gModuleName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedEntryList", gModuleName)
         End Try
         Return rs
     End Function
@@ -243,7 +243,7 @@ Public Class dDPClientMaster
 
             rs = OpenDataTable(sQuery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedCloseList", gModuleName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedCloseList", gModuleName)
         End Try
         Return rs
     End Function
@@ -275,7 +275,7 @@ Public Class dDPClientMaster
 
             rs = OpenDataTable(sQuery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedCorrectionList", gModuleName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedCorrectionList", gModuleName)
         End Try
         Return rs
     End Function
@@ -318,7 +318,7 @@ Public Class dDPClientMaster
 
             rs = OpenDataTable(sQuery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetClientList", gModuleName)
+            Throw LANVOVEXError(ex, "GetClientList", gModuleName)
         End Try
         Return rs
     End Function
@@ -341,7 +341,7 @@ Public Class dDPClientMaster
                 bExists = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "CustRecordExists", gModuleName)
+            Throw LANVOVEXError(ex, "CustRecordExists", gModuleName)
         End Try
         Return bExists
     End Function

@@ -18,7 +18,7 @@ Public Class dDPGRePaymentSchd
             Return OpenDataTable(subquery, dt, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -37,7 +37,7 @@ Public Class dDPGRePaymentSchd
             Next
             bSuccess = UpdateDataTable(dt)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
         Return bSuccess
     End Function
@@ -48,7 +48,7 @@ Public Class dDPGRePaymentSchd
             Dim subquery As String = GetSelectQuery("DPGRepaymentSchd") + " where AcNo = " + CStr(pAcno) + " And GuaranteeNo = " + CStr(pGuarNo)
             Return OpenDataTable(subquery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecords", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecords", gModuleName)
         End Try
     End Function
 

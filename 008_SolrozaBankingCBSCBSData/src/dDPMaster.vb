@@ -19,7 +19,7 @@ Public Class dDPMaster
             Return OpenDataTable(subquery, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -27,7 +27,7 @@ Public Class dDPMaster
         Try
             Return UpdateDataTable(rs)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -42,7 +42,7 @@ Public Class dDPMaster
             End If
             Return OpenDataTable(subquery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 
@@ -54,7 +54,7 @@ Public Class dDPMaster
             ExecuteQuery(querysql)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteRecord", gModuleName)
+            Throw LANVOVEXError(ex, "DeleteRecord", gModuleName)
         End Try
     End Function
 
@@ -68,7 +68,7 @@ Public Class dDPMaster
             Return nValue
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLastNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetLastNo", gModuleName)
         End Try
 
     End Function

@@ -35,7 +35,7 @@ Public Class dDailyAgent
             Return OpenDataTable(strSQL, dt, TableName, True)
 
         Catch Exp As Exception
-            Throw VSTLError(Exp, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(Exp, "GetRecord", gModuleName, True)
         End Try
 
     End Function
@@ -47,7 +47,7 @@ Public Class dDailyAgent
             InsertUpdateRecord = UpdateDataTable(dt, True)
 
         Catch Exp As Exception
-            Throw VSTLError(Exp, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(Exp, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 #End Region
@@ -83,7 +83,7 @@ Public Class dDailyAgent
             If dt.Rows.Count <= 0 Then Return dt
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 
@@ -101,7 +101,7 @@ Public Class dDailyAgent
 
         Try
             ' The branch row must exist, because Rows(0) on an empty result throws and the error
-            ' surfaces through VSTLError.
+            ' surfaces through LANVOVEXError.
             dt = dBranch.GetRecord(pBranchCode, Nothing)
             If Not IsDBNull(dt.Rows(0)("UserDeptWiseAutho")) Then
                 If dt.Rows(0)("UserDeptWiseAutho") = 1 Then
@@ -137,7 +137,7 @@ Public Class dDailyAgent
             GetUnAuthorisedList = OpenDataTable(strSQL, TableName, True)
 
         Catch Exp As Exception
-            Throw VSTLError(Exp, "GetUnAuthorisedList", gModuleName, True)
+            Throw LANVOVEXError(Exp, "GetUnAuthorisedList", gModuleName, True)
         End Try
     End Function
 
@@ -153,7 +153,7 @@ Public Class dDailyAgent
             UpdateDetailsThruEntryGen = OpenDataTable(strSQL, "", True)
 
         Catch Exp As Exception
-            Throw VSTLError(Exp, "UpdateDetailsThruEntryGen", gModuleName, True)
+            Throw LANVOVEXError(Exp, "UpdateDetailsThruEntryGen", gModuleName, True)
         End Try
     End Function
 #End Region
@@ -172,7 +172,7 @@ Public Class dDailyAgent
             GetAutoNo = Val(dt.Rows(0).Item("code"))
 
         Catch Exp As Exception
-            Throw VSTLError(Exp, "AutoNo", gModuleName, True)
+            Throw LANVOVEXError(Exp, "AutoNo", gModuleName, True)
         End Try
     End Function
 #End Region
@@ -196,7 +196,7 @@ Public Class dDailyAgent
                      " where(branchcode = " & branchcode & ")"
             GetGridList = OpenDataTable(strSQL, TableName, True)
         Catch Exp As Exception
-            Throw VSTLError(Exp, "GetList", gModuleName, True)
+            Throw LANVOVEXError(Exp, "GetList", gModuleName, True)
         End Try
 
     End Function
@@ -221,7 +221,7 @@ Public Class dDailyAgent
             End If
         Catch Ex As Exception
             rsAccounts = Nothing
-            Throw VSTLError(Ex, "GetOnlyAcName", gModuleName, True)
+            Throw LANVOVEXError(Ex, "GetOnlyAcName", gModuleName, True)
         End Try
     End Function
 
@@ -242,7 +242,7 @@ Public Class dDailyAgent
             End If
         Catch Ex As Exception
             rsAccounts = Nothing
-            Throw VSTLError(Ex, "GetOnlyAcName", gModuleName, True)
+            Throw LANVOVEXError(Ex, "GetOnlyAcName", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -261,7 +261,7 @@ Public Class dDailyAgent
                 GetOnlyAccNameComm = rsAccounts.Rows(0).Item("Name").ToString
             End If
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetOnlyAcName", gModuleName, True)
+            Throw LANVOVEXError(Ex, "GetOnlyAcName", gModuleName, True)
         End Try
     End Function
 #End Region
@@ -298,7 +298,7 @@ Public Class dDailyAgent
             If dt.Rows.Count <= 0 Then Return dt
             Return dt
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetListMergeCodeName", gModuleName, True)
+            Throw LANVOVEXError(Ex, "GetListMergeCodeName", gModuleName, True)
         End Try
     End Function
 
@@ -320,7 +320,7 @@ Public Class dDailyAgent
             Return True
 
         Catch Ex As Exception
-            Throw VSTLError(Ex, "IsLoginIdExists", gModuleName, True)
+            Throw LANVOVEXError(Ex, "IsLoginIdExists", gModuleName, True)
         End Try
     End Function
 #End Region
@@ -336,7 +336,7 @@ Public Class dDailyAgent
             strSql = dbHelper.GetSelectQuery(TableName) & " where UPPER(loginid) = '" & pLoginId.Trim.ToUpper.Replace("'", "''") & "' "
             GetRecordByLoginId = OpenDataTable(strSql, "", True)
         Catch Exp As Exception
-            Throw VSTLError(Exp, "GetRecordByLoginId", gModuleName, True)
+            Throw LANVOVEXError(Exp, "GetRecordByLoginId", gModuleName, True)
         End Try
     End Function
 #End Region
@@ -359,7 +359,7 @@ Public Class dDailyAgent
             Return rs
 
         Catch Exp As Exception
-            Throw VSTLError(Exp, "GetAgentDetail", "dUsers", True)
+            Throw LANVOVEXError(Exp, "GetAgentDetail", "dUsers", True)
         End Try
     End Function
 
@@ -376,7 +376,7 @@ Public Class dDailyAgent
             rs = OpenDataTable(strsql, TableName, True)
             Return rs
         Catch Exp As Exception
-            Throw VSTLError(Exp, "GetAllAgent", "dDailyAgent", True)
+            Throw LANVOVEXError(Exp, "GetAllAgent", "dDailyAgent", True)
         End Try
     End Function
 
@@ -393,7 +393,7 @@ Public Class dDailyAgent
                         " where code = " & intAgentcode & "  and branchcode = " & intBranchcode
             getDailyAgentdetails = OpenDataTable(strSql, "", True)
         Catch Exp As Exception
-            Throw VSTLError(Exp, "getDailyAgent", gModuleName, True)
+            Throw LANVOVEXError(Exp, "getDailyAgent", gModuleName, True)
         End Try
     End Function
 
@@ -407,7 +407,7 @@ Public Class dDailyAgent
         Try
             ExecuteQuery("update dailyagent set entrydate ='" & GetDateStringForSQL(dtEntryDate, False) & "' where branchcode =" & intBranchcode & " and code =" & intAgentcode, True, 180)
         Catch Exp As Exception
-            Throw VSTLError(Exp, "updateDailyAgentEntryDate", gModuleName, True)
+            Throw LANVOVEXError(Exp, "updateDailyAgentEntryDate", gModuleName, True)
         End Try
     End Function
 
@@ -419,7 +419,7 @@ Public Class dDailyAgent
         Try
             ExecuteQuery("update dailyagent set LastCreditDate ='" & GetDateStringForSQL(dtLastCreditDate, False) & "' where branchcode =" & intBranchcode & " and code =" & intAgentcode, True, 180)
         Catch Exp As Exception
-            Throw VSTLError(Exp, "updateDailyAgentEntryDate", gModuleName, True)
+            Throw LANVOVEXError(Exp, "updateDailyAgentEntryDate", gModuleName, True)
         End Try
     End Function
 End Class

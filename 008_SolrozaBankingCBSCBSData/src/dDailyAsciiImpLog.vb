@@ -42,7 +42,7 @@ Public Class dDailyAsciiImpLog
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
 
         End Try
 
@@ -59,7 +59,7 @@ Public Class dDailyAsciiImpLog
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
 
         End Try
 

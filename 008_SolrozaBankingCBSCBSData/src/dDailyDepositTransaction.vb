@@ -17,7 +17,7 @@ Imports Solroza.Banking.CBS.Enums.EnumClass
 Public Class dDailyDepositTransaction
     Inherits DataCommon
     ''' <summary>
-    ''' Passed to VSTLError so a wrapped error names this class.
+    ''' Passed to LANVOVEXError so a wrapped error names this class.
     ''' </summary>
     Protected Const gModuleName As String = "Solroza.Banking.CBS.CBSData.dDailyDepositTransaction"
     ''' <summary>
@@ -26,7 +26,7 @@ Public Class dDailyDepositTransaction
     Protected Const TableName As String = "DailyDepositTransaction"
     ''' <summary>
     ''' A non-blank sQuery replaces the whole statement and PrimKey is then ignored. Passing Nothing
-    ''' for sQuery fails in Trim and comes back through VSTLError.
+    ''' for sQuery fails in Trim and comes back through LANVOVEXError.
     ''' </summary>
     Public Function GetRecord(ByRef PrimKey As Short, Optional ByRef sQuery As String = "", Optional ByVal dt As DataTable = Nothing) As DataTable
         Try
@@ -38,7 +38,7 @@ Public Class dDailyDepositTransaction
             End If
             GetRecord = OpenDataTable(sSelect, dt, TableName, True)
         Catch excdp As Exception
-            Throw VSTLError(excdp, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(excdp, "GetRecord", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -68,7 +68,7 @@ Public Class dDailyDepositTransaction
             End If
             GetRangeOfRecord = OpenDataTable(strsql.ToString, dt, TableName, True)
         Catch excdp As Exception
-            Throw VSTLError(excdp, "GetRangeOfRecord", gModuleName, True)
+            Throw LANVOVEXError(excdp, "GetRangeOfRecord", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -86,7 +86,7 @@ Public Class dDailyDepositTransaction
             strsql.Append(" order by BranchCode, AgentCode ")
             GetRangeOfRecordForEntryGen = OpenDataTable(strsql.ToString, dt, TableName, True)
         Catch excdp As Exception
-            Throw VSTLError(excdp, "GetRangeOfRecordForEntryGen", gModuleName, True)
+            Throw LANVOVEXError(excdp, "GetRangeOfRecordForEntryGen", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -106,7 +106,7 @@ Public Class dDailyDepositTransaction
             strsql.Append(" order by BranchCode, AgentCode ")
             GetRangeOfRecordForEntryGenFI = OpenDataTable(strsql.ToString, dt, TableName, True)
         Catch excdp As Exception
-            Throw VSTLError(excdp, "GetRangeOfRecordForEntryGen", gModuleName, True)
+            Throw LANVOVEXError(excdp, "GetRangeOfRecordForEntryGen", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -130,7 +130,7 @@ Public Class dDailyDepositTransaction
             End If
             updateDailyDepositTransaction = ExecuteQuery(sQuery, True, 180)
         Catch excdp As Exception
-            Throw VSTLError(excdp, "updateDailyDepositTransaction", gModuleName, True)
+            Throw LANVOVEXError(excdp, "updateDailyDepositTransaction", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -147,7 +147,7 @@ Public Class dDailyDepositTransaction
                 Return True
             End If
         Catch excdp As Exception
-            Throw VSTLError(excdp, "UpdateDepositMasterFI", gModuleName, True)
+            Throw LANVOVEXError(excdp, "UpdateDepositMasterFI", gModuleName, True)
         Finally
         End Try
     End Function
@@ -165,7 +165,7 @@ Public Class dDailyDepositTransaction
             End If
             GetSumRangeOfRecordForEntryGen = OpenDataTable(strsql.ToString, dt, TableName, True)
         Catch excdp As Exception
-            Throw VSTLError(excdp, "GetSumRangeOfRecordForEntryGen", gModuleName, True)
+            Throw LANVOVEXError(excdp, "GetSumRangeOfRecordForEntryGen", gModuleName, True)
         End Try
     End Function
 
@@ -183,7 +183,7 @@ Public Class dDailyDepositTransaction
             End If
             GetFISumRangeOfRecordForEntryGen = OpenDataTable(strsql.ToString, dt, TableName, True)
         Catch excdp As Exception
-            Throw VSTLError(excdp, "GetSumRangeOfRecordForEntryGen", gModuleName, True)
+            Throw LANVOVEXError(excdp, "GetSumRangeOfRecordForEntryGen", gModuleName, True)
         End Try
     End Function
 
@@ -193,7 +193,7 @@ Public Class dDailyDepositTransaction
         Try
             InsertUpdateRecord = UpdateDataTable(dt, True)
         Catch excdp As Exception
-            Throw VSTLError(excdp, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(excdp, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -214,7 +214,7 @@ Public Class dDailyDepositTransaction
 
             InsertUpdateRecordFromPDA = UpdateDataTable(dt, True)
         Catch excdp As Exception
-            Throw VSTLError(excdp, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(excdp, "GetRecord", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -249,7 +249,7 @@ Public Class dDailyDepositTransaction
 
             GetDistributionListForAgent = OpenDataTable(sSQL, dt, TableName, True)
         Catch excdp As Exception
-            Throw VSTLError(excdp, "GetDistributionListForAgent", gModuleName, True)
+            Throw LANVOVEXError(excdp, "GetDistributionListForAgent", gModuleName, True)
         End Try
     End Function
 
@@ -283,7 +283,7 @@ Public Class dDailyDepositTransaction
 
             GetDistributionListForAgentNew = OpenDataTable(sSQL, dt, TableName, True)
         Catch excdp As Exception
-            Throw VSTLError(excdp, "GetDistributionListForAgent", gModuleName, True)
+            Throw LANVOVEXError(excdp, "GetDistributionListForAgent", gModuleName, True)
         End Try
     End Function
 
@@ -304,7 +304,7 @@ Public Class dDailyDepositTransaction
             sSQL = "Select count(*) From DailyDepositTransaction   where isnull(status,0) <> 9 " & sCondition & "  and AgentCode = " & plngAgentCode & " and ImportDate = '" & GetDateStringForSQL(CDate(pDate), False) & "'"
             CheckDuplicateDDInsallment = CBool(ExecuteScalar(sSQL, True))
         Catch excdp As Exception
-            Throw VSTLError(excdp, "CheckDuplicateDDInsallment", gModuleName, True)
+            Throw LANVOVEXError(excdp, "CheckDuplicateDDInsallment", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -327,7 +327,7 @@ Public Class dDailyDepositTransaction
             ExecuteQuery(sSQL, True, 180)
             DeleteExistingRecords = True
         Catch excdp As Exception
-            Throw VSTLError(excdp, "DeleteExistingRecords", gModuleName, True)
+            Throw LANVOVEXError(excdp, "DeleteExistingRecords", gModuleName, True)
         End Try
     End Function
 
@@ -396,7 +396,7 @@ Public Class dDailyDepositTransaction
             End If
             Return Nothing
         Catch excdp As Exception
-            Throw VSTLError(excdp, "GetList", gModuleName, True)
+            Throw LANVOVEXError(excdp, "GetList", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -426,7 +426,7 @@ Public Class dDailyDepositTransaction
             GetListGroupedByAgentDate = OpenDataTable(strsql.ToString, TableName, True)
 
         Catch excdp As Exception
-            Throw VSTLError(excdp, "GetListGroupedByAgentDate", gModuleName, True)
+            Throw LANVOVEXError(excdp, "GetListGroupedByAgentDate", gModuleName, True)
         End Try
     End Function
 
@@ -447,7 +447,7 @@ Public Class dDailyDepositTransaction
 
             Return dt
         Catch excdp As Exception
-            Throw VSTLError(excdp, "GetListGroupedByAgentDate", gModuleName, True)
+            Throw LANVOVEXError(excdp, "GetListGroupedByAgentDate", gModuleName, True)
         End Try
     End Function
 
@@ -476,7 +476,7 @@ Public Class dDailyDepositTransaction
                 Return 0
             End If
         Catch excdp As Exception
-            Throw VSTLError(excdp, "GetDistributedAmountByOtherAgents", gModuleName, True)
+            Throw LANVOVEXError(excdp, "GetDistributedAmountByOtherAgents", gModuleName, True)
         End Try
 
     End Function
@@ -542,7 +542,7 @@ Public Class dDailyDepositTransaction
             dt = OpenDataTable(sQuery, TableName, True)
             Return dt
         Catch excdp As Exception
-            Throw VSTLError(excdp, "GetListForAgentCommission", gModuleName, True)
+            Throw LANVOVEXError(excdp, "GetListForAgentCommission", gModuleName, True)
         End Try
 
     End Function
@@ -579,7 +579,7 @@ Public Class dDailyDepositTransaction
             TrnAmt = OpenDataTable(sQuery, TableName, True)
             Return TrnAmt
         Catch excdp As Exception
-            Throw VSTLError(excdp, "GetListForAgentCommissionMonthWise", gModuleName, True)
+            Throw LANVOVEXError(excdp, "GetListForAgentCommissionMonthWise", gModuleName, True)
         End Try
 
     End Function
@@ -595,7 +595,7 @@ Public Class dDailyDepositTransaction
             sSQL = dbHelper.GetSelectQuery("dailyDepositTransaction") & " where 1= 2"
             dt = OpenDataTable(sSQL, TableName, True)
         Catch excdp As Exception
-            Throw VSTLError(excdp, "GetBlackRecordForDistribution", gModuleName, True)
+            Throw LANVOVEXError(excdp, "GetBlackRecordForDistribution", gModuleName, True)
         End Try
         Return dt
     End Function
@@ -612,7 +612,7 @@ Public Class dDailyDepositTransaction
             dt = OpenDataTable(sqlStr, TableName, True)
             Return dt
         Catch excdp As Exception
-            Throw VSTLError(excdp, "GetRangeOfRecordsForAgentComm", gModuleName, True)
+            Throw LANVOVEXError(excdp, "GetRangeOfRecordsForAgentComm", gModuleName, True)
         End Try
     End Function
 
@@ -626,7 +626,7 @@ Public Class dDailyDepositTransaction
             ExecuteQuery(sqlStr, True, 180)
             Return True
         Catch excdp As Exception
-            Throw VSTLError(excdp, "MarkDailyDepTrnAsCommGen", gModuleName, True)
+            Throw LANVOVEXError(excdp, "MarkDailyDepTrnAsCommGen", gModuleName, True)
         End Try
 
     End Function
@@ -643,7 +643,7 @@ Public Class dDailyDepositTransaction
             dt = OpenDataTable(sSQL, TableName, True)
             Return dt
         Catch excdp As Exception
-            Throw VSTLError(excdp, "GetPendingEntriesOfComm", gModuleName, True)
+            Throw LANVOVEXError(excdp, "GetPendingEntriesOfComm", gModuleName, True)
         End Try
 
     End Function
@@ -674,7 +674,7 @@ Public Class dDailyDepositTransaction
             End If
             GetPendingEntriesForAcNo = OpenDataTable(strsql.ToString, TableName, True)
         Catch excdp As Exception
-            Throw VSTLError(excdp, "GetPendingEntriesForAcNo", gModuleName, True)
+            Throw LANVOVEXError(excdp, "GetPendingEntriesForAcNo", gModuleName, True)
         End Try
     End Function
 
@@ -693,7 +693,7 @@ Public Class dDailyDepositTransaction
             ExecuteQuery(sSQL, True, 180)
             DeleteEntriesBeforeUpdateData = True
         Catch excdp As Exception
-            Throw VSTLError(excdp, "DeleteEntriesBeforeUpdateData", gModuleName, True)
+            Throw LANVOVEXError(excdp, "DeleteEntriesBeforeUpdateData", gModuleName, True)
         End Try
     End Function
 
@@ -710,7 +710,7 @@ Public Class dDailyDepositTransaction
             sSQL = sSQL & " order by AgentCode "
             GetRangeOfRecordForEntryGenGolbal = OpenDataTable(sSQL, dt, TableName, True)
         Catch excdp As Exception
-            Throw VSTLError(excdp, "GetRangeOfRecordForEntryGenGolbal", gModuleName, True)
+            Throw LANVOVEXError(excdp, "GetRangeOfRecordForEntryGenGolbal", gModuleName, True)
         End Try
     End Function
 
@@ -731,7 +731,7 @@ Public Class dDailyDepositTransaction
 
             GetRangeOfRecordForEntryGenGolbalFI = OpenDataTable(sSQL, dt, TableName, True)
         Catch excdp As Exception
-            Throw VSTLError(excdp, "GetRangeOfRecordForEntryGenGolbalFI", gModuleName, True)
+            Throw LANVOVEXError(excdp, "GetRangeOfRecordForEntryGenGolbalFI", gModuleName, True)
         End Try
     End Function
 
@@ -756,7 +756,7 @@ Public Class dDailyDepositTransaction
             End If
             Return False
         Catch excdp As Exception
-            Throw VSTLError(excdp, "IsEntryGenerationPending", gModuleName, True)
+            Throw LANVOVEXError(excdp, "IsEntryGenerationPending", gModuleName, True)
         Finally
             Counter = Nothing
             If Not strsql Is Nothing Then
@@ -787,7 +787,7 @@ Public Class dDailyDepositTransaction
             End If
             Return False
         Catch excdp As Exception
-            Throw VSTLError(excdp, "IsEntryGenerationPendingNew", gModuleName, True)
+            Throw LANVOVEXError(excdp, "IsEntryGenerationPendingNew", gModuleName, True)
         Finally
             Counter = Nothing
             strsql = Nothing
@@ -808,7 +808,7 @@ Public Class dDailyDepositTransaction
             sSQL = "update depositmaster set DepositAmount = " & GetIsNullForSQL() & "(DepositAmount,0) + " & pTrnAmount & ", InstallmentPaidDate = '" & GetDateStringForSQL(pTrndate, False) & "' ,PaidInstallment = " & GetIsNullForSQL() & "(PaidInstallment,0) + 1 where acno = " & pAcno & " and depositnumber = " & pDepositNo & " and status <> 9"
             UpdateDepositmasterAfterVoucherGen = ExecuteQuery(sSQL, True, 180)
         Catch excdp As Exception
-            Throw VSTLError(excdp, "UpdateDepositmasterAfterVoucherGen", gModuleName, True)
+            Throw LANVOVEXError(excdp, "UpdateDepositmasterAfterVoucherGen", gModuleName, True)
         End Try
     End Function
 
@@ -859,7 +859,7 @@ Public Class dDailyDepositTransaction
             dt = OpenDataTable(sQuery, TableName, True)
             Return dt
         Catch excdp As Exception
-            Throw VSTLError(excdp, "GetListForAgentCommissionBRISAREL", gModuleName, True)
+            Throw LANVOVEXError(excdp, "GetListForAgentCommissionBRISAREL", gModuleName, True)
         End Try
 
     End Function
@@ -1077,7 +1077,7 @@ Public Class dDailyDepositTransaction
             TrnAmt = OpenDataTable("select * from " & tmpTable & " order by agentcode ", "", True)
             Return TrnAmt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAgentCommissionMonthWiseBRISAREL", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForAgentCommissionMonthWiseBRISAREL", gModuleName, True)
         Finally
             ' Runs on success and on error, so a failed run still removes the table. The SQL
             ' Server temporary table and the ordinary table use different drop helpers.
@@ -1282,7 +1282,7 @@ Public Class dDailyDepositTransaction
             TrnAmt = OpenDataTable("select * from " & tmpTable & " order by agentcode,Acno,Transactiondate ", "", True)
             Return TrnAmt
         Catch excdp As Exception
-            Throw VSTLError(excdp, "GetListForAgentCommissionMonthWiseBRISARELForDetailRep", gModuleName, True)
+            Throw LANVOVEXError(excdp, "GetListForAgentCommissionMonthWiseBRISARELForDetailRep", gModuleName, True)
         Finally
             ' Drops the table on success and on error, as in the summary version.
             If DBType = DataBaseTypeEnum.SqlDataBase Then
@@ -1311,7 +1311,7 @@ Public Class dDailyDepositTransaction
             ExecuteQuery(sqlStr, True, 180)
             Return True
         Catch excdp As Exception
-            Throw VSTLError(excdp, "MarkDailyDepTrnAsCommGenBRISAREL", gModuleName, True)
+            Throw LANVOVEXError(excdp, "MarkDailyDepTrnAsCommGenBRISAREL", gModuleName, True)
         End Try
 
     End Function
@@ -1333,7 +1333,7 @@ Public Class dDailyDepositTransaction
             End If
             Return Nothing
         Catch excdp As Exception
-            Throw VSTLError(excdp, "GetList", gModuleName, True)
+            Throw LANVOVEXError(excdp, "GetList", gModuleName, True)
         End Try
     End Function
 
@@ -1359,7 +1359,7 @@ Public Class dDailyDepositTransaction
             Return 0
 
         Catch excdp As Exception
-            Throw VSTLError(excdp, "GetCBSAcNo", gModuleName, True)
+            Throw LANVOVEXError(excdp, "GetCBSAcNo", gModuleName, True)
         End Try
     End Function
 
@@ -1367,7 +1367,7 @@ Public Class dDailyDepositTransaction
     ''' Rebuilds a comma list of integers in invariant form, removing spaces and single quotes
     ''' around each item: "12, '7' ,3" becomes "12,7,3". An empty string, an empty item as in
     ''' "1,,2", or a non-integer raises ArgumentException, which the calling methods wrap through
-    ''' VSTLError.
+    ''' LANVOVEXError.
     ''' </summary>
     Private Shared Function ToNumericInList(ByVal pList As String) As String
         Dim values As New System.Collections.Generic.List(Of String)
@@ -1396,7 +1396,7 @@ Public Class dDailyDepositTransaction
             Return 0
 
         Catch excdp As Exception
-            Throw VSTLError(excdp, "GetNextDDTAutoNo", gModuleName, True)
+            Throw LANVOVEXError(excdp, "GetNextDDTAutoNo", gModuleName, True)
         End Try
     End Function
 

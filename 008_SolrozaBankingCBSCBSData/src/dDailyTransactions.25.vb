@@ -229,7 +229,7 @@ Partial Public Class dDailytransactions
 
             Return dt345Stmt
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetStatementListForMultipleAcForBalGroup", g_modName, True)
+            Throw LANVOVEXError(Ex, "GetStatementListForMultipleAcForBalGroup", g_modName, True)
         Finally
             ' Runs on success and on error, so the per-terminal table never outlives the call.
             If str345CmdStmtTmp.Trim <> "" Then
@@ -262,12 +262,12 @@ Partial Public Class dDailytransactions
 
             GetDataForGenerateChargesPLVoucherToPLAc = dtData
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDataForGenerateChargesPLVoucherToPLAc", g_modName, True)
+            Throw LANVOVEXError(ex, "GetDataForGenerateChargesPLVoucherToPLAc", g_modName, True)
         End Try
     End Function
     ''' <summary>
     ''' CDate raises an error when pWorkingdate cannot be converted. The catch block then
-    ''' rethrows it through VSTLError.
+    ''' rethrows it through LANVOVEXError.
     ''' </summary>
     Public Function GetDataToCreateStaxApplyLogForDirectGLVoucher(ByVal pWorkingdate As Object, ByVal pGLPL As Short) As DataTable
         Dim dtData As DataTable = Nothing
@@ -299,7 +299,7 @@ Partial Public Class dDailytransactions
 
             GetDataToCreateStaxApplyLogForDirectGLVoucher = dtData
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDataToCreateStaxApplyLogForDirectGLVoucher", g_modName, True)
+            Throw LANVOVEXError(ex, "GetDataToCreateStaxApplyLogForDirectGLVoucher", g_modName, True)
         End Try
     End Function
 
@@ -315,7 +315,7 @@ Partial Public Class dDailytransactions
 
             GetListOfDepositVouchres = dtData
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetListOfDepositVouchres", g_modName, True)
+            Throw LANVOVEXError(Ex, "GetListOfDepositVouchres", g_modName, True)
         End Try
     End Function
 
@@ -333,7 +333,7 @@ Partial Public Class dDailytransactions
             ' the return at 0 if a null still comes back.
             If Not IsDBNull(dblDebit) Then GetTodaysDebitByCash = dblDebit
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTodaysDebitByCash", g_modName, True)
+            Throw LANVOVEXError(ex, "GetTodaysDebitByCash", g_modName, True)
         End Try
     End Function
 
@@ -347,7 +347,7 @@ Partial Public Class dDailytransactions
             dblDebit = ExecuteScalar(sCmdSelect, True)
             If Not IsDBNull(dblDebit) Then GetTodaysDebit = dblDebit
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTodaysDebit", g_modName, True)
+            Throw LANVOVEXError(ex, "GetTodaysDebit", g_modName, True)
         End Try
     End Function
 
@@ -363,7 +363,7 @@ Partial Public Class dDailytransactions
             ' pAcNo.
             UpdateWeeklyDrTurnOver = True
         Catch Ex As Exception
-            Throw VSTLError(Ex, "UpdateWeeklyDrTurnOver", g_modName, True)
+            Throw LANVOVEXError(Ex, "UpdateWeeklyDrTurnOver", g_modName, True)
         End Try
     End Function
 
@@ -383,7 +383,7 @@ Partial Public Class dDailytransactions
             ExecuteQuery(str332CmdUpdate, True, 180)
             UpdateSprDetailsForValidTrnWithTD = True
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetValidTransListForSprMarking", g_modName, True)
+            Throw LANVOVEXError(Ex, "GetValidTransListForSprMarking", g_modName, True)
         End Try
     End Function
 
@@ -406,7 +406,7 @@ Partial Public Class dDailytransactions
             ExecuteQuery(str332CmdUpdate, True, 180)
         Catch Ex As Exception
 
-            Throw VSTLError(Ex, "UpdateLockerApproDetails", g_modName, True)
+            Throw LANVOVEXError(Ex, "UpdateLockerApproDetails", g_modName, True)
         End Try
     End Function
 

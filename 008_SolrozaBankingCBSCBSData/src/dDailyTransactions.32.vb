@@ -238,7 +238,7 @@ Partial Public Class dDailytransactions
                     pobjDB.ErrorStr = pobjDB.ErrorStr & " Rollback of Trans OBJ failed Step - 48" & ex2.ToString
                 End Try
             End If
-            Throw VSTLError(ex, "GenerateATMOfflineTransactions", g_modName, True)
+            Throw LANVOVEXError(ex, "GenerateATMOfflineTransactions", g_modName, True)
         Finally
             pobjDB.ErrorStr = pobjDB.ErrorStr & sBR & SBT
             SBT = ""
@@ -730,7 +730,7 @@ GoAheadVouchers:
                     pobjDB.ErrorStr = pobjDB.ErrorStr & " Rollback of Trans OBJ failed Step - 48" & ex2.ToString
                 End Try
             End If
-            Throw VSTLError(ex, "CreateATMOnlineChargesVouchers", g_modName, True)
+            Throw LANVOVEXError(ex, "CreateATMOnlineChargesVouchers", g_modName, True)
         Finally
             ' Restored on every exit, exceptions included. The dly fields are not restored and
             ' hold the last entry posted.

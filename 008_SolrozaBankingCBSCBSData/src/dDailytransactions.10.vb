@@ -409,7 +409,7 @@ Partial Public Class dDailytransactions
 
         Catch ex As Exception
             ' The error is logged and the method still returns True.
-            VSTLError(ex, "InsertTransferBatchRecordsInAlerts", g_modName, True)
+            LANVOVEXError(ex, "InsertTransferBatchRecordsInAlerts", g_modName, True)
             MarkAlertsFromTransferBatch = True
         Finally
             ' Runs on every path, including the early returns, so each table and list is released

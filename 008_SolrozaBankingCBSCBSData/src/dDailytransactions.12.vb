@@ -8,7 +8,7 @@ Partial Public Class dDailytransactions
 #Region "VoucherBatch"
 
     ''' <summary>
-    ''' Returns True only after both statements run. Any failure is rethrown through VSTLError,
+    ''' Returns True only after both statements run. Any failure is rethrown through LANVOVEXError,
     ''' never returned as False.
     ''' </summary>
     Public Function MarkTransferBatchRejected(ByVal iBranchCode As Double, ByVal iBatchID As Integer, ByVal iSupervisor As Integer, ByVal iAuthoNode As Integer, ByVal iRejectCode As Short) As Boolean
@@ -62,7 +62,7 @@ Partial Public Class dDailytransactions
             ExecuteQuery(strSQL, True, 180)
             MarkTransferBatchRejected = True
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkTransferBatchRejected", g_modName, True)
+            Throw LANVOVEXError(ex, "MarkTransferBatchRejected", g_modName, True)
         End Try
     End Function
 
@@ -77,7 +77,7 @@ Partial Public Class dDailytransactions
                 " and crdr = 6 and status = 0 and authorised = 0 and type < 26 and chequenumber <> 0 and (vouchertype = 1 or vouchertype=1029)"
             Return OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRSForChequePaidFromTransferBatch", g_modName, True)
+            Throw LANVOVEXError(ex, "GetRSForChequePaidFromTransferBatch", g_modName, True)
         End Try
     End Function
 
@@ -107,7 +107,7 @@ Partial Public Class dDailytransactions
 
             Return OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRSForTDFromTransferBatch", g_modName, True)
+            Throw LANVOVEXError(ex, "GetRSForTDFromTransferBatch", g_modName, True)
         End Try
     End Function
 
@@ -158,12 +158,12 @@ L_Return:
             Return OpenDataTable(strSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRSForLoanFromTransferBatch", g_modName, True)
+            Throw LANVOVEXError(ex, "GetRSForLoanFromTransferBatch", g_modName, True)
         End Try
     End Function
 
     Public Function GetRSForAdvanceFromTransferBatch(ByVal iBranchCode As Double, ByVal iBatchID As Integer) As DataTable
-        ' This is read outside the Try, so a failure here is not wrapped by VSTLError.
+        ' This is read outside the Try, so a failure here is not wrapped by LANVOVEXError.
         Dim bytBankNature As Short = getBankNature()
         Dim strSQL As String
         Try
@@ -190,7 +190,7 @@ L_Return:
 L_Return:
             Return OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRSForAdvanceFromTransferBatch", g_modName, True)
+            Throw LANVOVEXError(ex, "GetRSForAdvanceFromTransferBatch", g_modName, True)
         End Try
     End Function
 
@@ -297,7 +297,7 @@ L_Return:
 L_Return:
             tblTemp = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckTransferBatchValidForPassing", g_modName, True)
+            Throw LANVOVEXError(ex, "CheckTransferBatchValidForPassing", g_modName, True)
         End Try
     End Function
 
@@ -326,7 +326,7 @@ L_Return:
             End If
             tblTemp = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckTransferBatchValidForRejection", g_modName, True)
+            Throw LANVOVEXError(ex, "CheckTransferBatchValidForRejection", g_modName, True)
         End Try
     End Function
 

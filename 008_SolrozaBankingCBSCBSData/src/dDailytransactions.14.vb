@@ -27,7 +27,7 @@ Partial Public Class dDailytransactions
             ' checked here.
             Return True
         Catch err As Exception
-            Throw VSTLError(err, "UpdateMTTTInstrumentNo", g_modName, True)
+            Throw LANVOVEXError(err, "UpdateMTTTInstrumentNo", g_modName, True)
         End Try
     End Function
 
@@ -54,7 +54,7 @@ Partial Public Class dDailytransactions
 
             Return (OpenDataTable(sSql, TableName, True))
         Catch err As Exception
-            Throw VSTLError(err, "GetRsForCrossCurrFromTransferBatch", g_modName, True)
+            Throw LANVOVEXError(err, "GetRsForCrossCurrFromTransferBatch", g_modName, True)
         End Try
     End Function
 
@@ -74,7 +74,7 @@ Partial Public Class dDailytransactions
             sSql = dbHelper.GetSelectQuery("dailytransactions") & s
             Return OpenDataTable(sSql, TableName, True)
         Catch err As Exception
-            Throw VSTLError(err, "GetRSForRemittanceFromTransferBatch", g_modName, True)
+            Throw LANVOVEXError(err, "GetRSForRemittanceFromTransferBatch", g_modName, True)
         End Try
     End Function
 
@@ -94,7 +94,7 @@ Partial Public Class dDailytransactions
             sSql = s
             Return OpenDataTable(sSql, TableName, True)
         Catch err As Exception
-            Throw VSTLError(err, "GetRSForRemittanceFromTransferBatch", g_modName, True)
+            Throw LANVOVEXError(err, "GetRSForRemittanceFromTransferBatch", g_modName, True)
         End Try
     End Function
     Public Function GetRSForRemittanceFromTransferBatchDebitAcno(ByVal iBranchCode As Double, ByVal iBatchID As Integer) As DataTable
@@ -109,7 +109,7 @@ Partial Public Class dDailytransactions
             sSql = dbHelper.GetSelectQuery("dailytransactions") & s
             Return OpenDataTable(sSql, TableName, True)
         Catch err As Exception
-            Throw VSTLError(err, "GetRSForRemittanceFromTransferBatch", g_modName, True)
+            Throw LANVOVEXError(err, "GetRSForRemittanceFromTransferBatch", g_modName, True)
         End Try
     End Function
 
@@ -159,7 +159,7 @@ Partial Public Class dDailytransactions
             ExecuteQuery(sSql, True, 180)
             Return True
         Catch err As Exception
-            Throw VSTLError(err, "UpdatePensionDetails", g_modName, True)
+            Throw LANVOVEXError(err, "UpdatePensionDetails", g_modName, True)
         End Try
     End Function
 
@@ -195,7 +195,7 @@ Partial Public Class dDailytransactions
             ExecuteQuery(sSql, True, 180)
 
         Catch err As Exception
-            Throw VSTLError(err, "UpdateLockerDetails", g_modName, True)
+            Throw LANVOVEXError(err, "UpdateLockerDetails", g_modName, True)
         End Try
     End Function
 
@@ -209,7 +209,7 @@ Partial Public Class dDailytransactions
             sSql = dbHelper.GetSelectQuery("dailytransactions") & s
             Return OpenDataTable(sSql, TableName, True)
         Catch err As Exception
-            Throw VSTLError(err, "GetRsForLockerFromTransferBatch", g_modName, True)
+            Throw LANVOVEXError(err, "GetRsForLockerFromTransferBatch", g_modName, True)
         End Try
     End Function
 
@@ -223,7 +223,7 @@ Partial Public Class dDailytransactions
             sSql = dbHelper.GetSelectQuery("dailytransactions") & s
             Return OpenDataTable(sSql, TableName, True)
         Catch err As Exception
-            Throw VSTLError(err, "GetRsForPensionPaymentTransferBatch", g_modName, True)
+            Throw LANVOVEXError(err, "GetRsForPensionPaymentTransferBatch", g_modName, True)
         End Try
     End Function
 
@@ -237,7 +237,7 @@ Partial Public Class dDailytransactions
             sSql = "select d.* from dailytransactions d,accounts a where d.branchcode = " & iBranchCode & " and d.scrollid = " & iBatchID & " and d.status = 0 and d.authorised = 0 and d.crdr=3 and d.acno=a.acno and d.actype=a.actype and a.basetype in (4,5)"
             Return OpenDataTable(sSql, "NPARecovery", True)
         Catch err As Exception
-            Throw VSTLError(err, "GetRsForNPARecoveryFromTransferBatch", g_modName, True)
+            Throw LANVOVEXError(err, "GetRsForNPARecoveryFromTransferBatch", g_modName, True)
         End Try
     End Function
 #End Region
@@ -294,7 +294,7 @@ Partial Public Class dDailytransactions
             sSql = sSql & " order by d.auto"
             Return OpenDataTable(sSql, TableName, True)
         Catch err As Exception
-            Throw VSTLError(err, "GetListForOLTASTrns", g_modName, True)
+            Throw LANVOVEXError(err, "GetListForOLTASTrns", g_modName, True)
         End Try
     End Function
 #End Region
@@ -325,7 +325,7 @@ Partial Public Class dDailytransactions
                 End If
             End If
         Catch err As Exception
-            Throw VSTLError(err, "IsUnAuthCollAccountEntriesFound", g_modName, True)
+            Throw LANVOVEXError(err, "IsUnAuthCollAccountEntriesFound", g_modName, True)
         End Try
     End Function
 #End Region
@@ -347,7 +347,7 @@ Partial Public Class dDailytransactions
             ExecuteQuery(sSql, True, 180)
             Return True
         Catch err As Exception
-            Throw VSTLError(err, "UpdateDetailsOfCrossCurrencyTrn", g_modName, True)
+            Throw LANVOVEXError(err, "UpdateDetailsOfCrossCurrencyTrn", g_modName, True)
         End Try
     End Function
 #End Region
@@ -372,7 +372,7 @@ Partial Public Class dDailytransactions
                              & " and trndate = '" & TrnDate.ToString(SQLDATEFORMAT(False), usCulture) & "' and auto = " & pAutoNo
             Return OpenDataTable(sSql, TableName, True)
         Catch err As Exception
-            Throw VSTLError(err, "GetRecordForView", g_modName, True)
+            Throw LANVOVEXError(err, "GetRecordForView", g_modName, True)
         End Try
     End Function
 #End Region
@@ -401,7 +401,7 @@ Partial Public Class dDailytransactions
             End If
 
         Catch err As Exception
-            Throw VSTLError(err, "CheckAnyTellerGLEntryFnd", g_modName, True)
+            Throw LANVOVEXError(err, "CheckAnyTellerGLEntryFnd", g_modName, True)
         End Try
     End Function
 #End Region
@@ -415,7 +415,7 @@ Partial Public Class dDailytransactions
         Try
             Return 0
         Catch err As Exception
-            Throw VSTLError(err, "GetUnAuthoTellerAmount", g_modName, True)
+            Throw LANVOVEXError(err, "GetUnAuthoTellerAmount", g_modName, True)
         End Try
     End Function
 #End Region

@@ -77,7 +77,7 @@ Partial Public Class dDailytransactions
 
             GetTellerPosition = OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTellerPosition", g_modName, True)
+            Throw LANVOVEXError(ex, "GetTellerPosition", g_modName, True)
         End Try
     End Function
 #End Region
@@ -193,7 +193,7 @@ Partial Public Class dDailytransactions
             GetListBySpecificCriteria = OpenDataTable(strSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListBySpecificCriteria", g_modName, True)
+            Throw LANVOVEXError(ex, "GetListBySpecificCriteria", g_modName, True)
         End Try
     End Function
     Function GetListBasedOnSearchCriteria(ByVal pAutoNo As Integer, ByVal pTrnDate As Date, _
@@ -249,7 +249,7 @@ Partial Public Class dDailytransactions
             GetListBasedOnSearchCriteria = OpenDataTable(strSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListBasedOnSearchCriteria", g_modName, True)
+            Throw LANVOVEXError(ex, "GetListBasedOnSearchCriteria", g_modName, True)
         End Try
     End Function
 #End Region
@@ -271,7 +271,7 @@ Partial Public Class dDailytransactions
             ExecuteQuery(strSQL, True, 180)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateAcnoForInterBrTrans", g_modName, True)
+            Throw LANVOVEXError(ex, "UpdateAcnoForInterBrTrans", g_modName, True)
         End Try
     End Function
 
@@ -356,7 +356,7 @@ Partial Public Class dDailytransactions
             End If
             GetInterBranchTransactionRecords = OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetInterBranchTransactionRecords", g_modName, True)
+            Throw LANVOVEXError(ex, "GetInterBranchTransactionRecords", g_modName, True)
         End Try
     End Function
 #End Region
@@ -478,7 +478,7 @@ Partial Public Class dDailytransactions
             GetTransListByTDBatchNoForView = OpenDataTable(strSQL, "TransList", True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTransListByTDBatchNoForView", g_modName, True)
+            Throw LANVOVEXError(ex, "GetTransListByTDBatchNoForView", g_modName, True)
         End Try
     End Function
 

@@ -62,7 +62,7 @@ Partial Public Class dDailytransactions
             Return OpenDataTable(strSQL, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFinalListForSearchCriteria", g_modName)
+            Throw LANVOVEXError(ex, "GetFinalListForSearchCriteria", g_modName)
         End Try
     End Function
 
@@ -142,7 +142,7 @@ Partial Public Class dDailytransactions
             End If
             Return OpenDataTable(strSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetValidTransListForSprMarking", g_modName)
+            Throw LANVOVEXError(ex, "GetValidTransListForSprMarking", g_modName)
         End Try
     End Function
     Public Function UpdateSprDetailsForValidTrn(ByVal pBranchId As Integer, ByVal pTrnDate As Date, ByVal pAutoNo As Integer, ByVal pSpr As Integer, ByVal pAuthoNode As Integer) As Boolean
@@ -163,7 +163,7 @@ Partial Public Class dDailytransactions
             ExecuteQuery(strQuery, True)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetValidTransListForSprMarking", g_modName)
+            Throw LANVOVEXError(ex, "GetValidTransListForSprMarking", g_modName)
         End Try
     End Function
     Protected Function GetCustomerHighNtWorthVIPStatus(ByVal lngCustomerId As Long, ByRef blnHighNetWorth As Boolean, ByRef blnVip As Boolean) As DataTable
@@ -173,7 +173,7 @@ Partial Public Class dDailytransactions
             rsTemp = OpenDataTable(strSQL, TableName)
             Return rsTemp
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCustomerHighNtWorthVIPStatus", g_modName)
+            Throw LANVOVEXError(ex, "GetCustomerHighNtWorthVIPStatus", g_modName)
         Finally
             rsTemp = Nothing
         End Try
@@ -187,7 +187,7 @@ Partial Public Class dDailytransactions
         Dim dtFirstMthTrnLastDate, dtWorkingDate As Date
         Dim strSQLParticulars As String = Replace(pNewParticulars, "'", "''")
         ' The first bankparameters row supplies the first-month table, its last date and the
-        ' working date. This method has no Try, so errors reach the caller without VSTLError
+        ' working date. This method has no Try, so errors reach the caller without LANVOVEXError
         ' wrapping.
         If DBType = 2 Then 'for oracle
             rsTemp = OpenDataTable("select " & dbHelper.GetFieldNames("bankparameters") & " from bankparameters Where RowNum = 1")
@@ -251,7 +251,7 @@ Partial Public Class dDailytransactions
                     & "' and CashierAuto = " & AutoID
             Return OpenDataTable(strSql, dt, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMultiAutho", g_modName)
+            Throw LANVOVEXError(ex, "GetMultiAutho", g_modName)
         End Try
     End Function
     Public Function GetInterBrAccountDetails(ByVal pTrnDate As Date, ByVal pBranchCode As Integer, ByVal pAcno As Double, ByVal pTDBatchNumber As Long, ByVal pCrDr As TransactionNatureEnum) As DataTable
@@ -287,7 +287,7 @@ Partial Public Class dDailytransactions
             End If
             Return OpenDataTable(strSQL, "TempInterBRDetails")
         Catch ex As Exception
-            Throw VSTLError(ex, "GetInterBrAccountDetails", g_modName)
+            Throw LANVOVEXError(ex, "GetInterBrAccountDetails", g_modName)
         End Try
     End Function
     Public Function GetAcDetailsForValidation(ByVal pBaseType As Integer, ByVal pAcno As Double, ByVal pBranchCode As Long, ByVal pWorkingDate As Date) As DataTable
@@ -309,7 +309,7 @@ Partial Public Class dDailytransactions
             End If
             Return OpenDataTable(strSql, "AcValidList")
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcDetailsForValidation", g_modName)
+            Throw LANVOVEXError(ex, "GetAcDetailsForValidation", g_modName)
         End Try
     End Function
     Public Function GetOnLineAcIndListInTrfBatch(ByVal pTrnBranchCode As Long, ByVal pScrollId As Long, ByVal pTDBatchNumber As Long) As DataTable
@@ -319,7 +319,7 @@ Partial Public Class dDailytransactions
                    " and " & GetIsNullForSQL() & "(b.onlineacopenind,0)=1 and d.scrollid=" & pScrollId & " and d.transactioncode=" & pTrnBranchCode & " order by d.crdr"
             Return OpenDataTable(strSQL, "OnLineAcList")
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOnlineAcIndListInTrfBatch", g_modName)
+            Throw LANVOVEXError(ex, "GetOnlineAcIndListInTrfBatch", g_modName)
         End Try
     End Function
     Public Function GetRsForPointerAcsForTransferBatch(ByVal iBranchCode As Double, ByVal iBatchID As Long) As DataTable
@@ -331,7 +331,7 @@ Partial Public Class dDailytransactions
                     " and transactioncode=branchcode"
             Return OpenDataTable(strQuery, "PointerTrans")
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRsForPointerAcsForTransferBatch", g_modName)
+            Throw LANVOVEXError(ex, "GetRsForPointerAcsForTransferBatch", g_modName)
         End Try
     End Function
     Public Function UpdateChargesDetailsInAcMst(ByVal pAcno As Double, ByVal pAmount As Decimal, ByVal pChgDate As Date) As Boolean
@@ -344,7 +344,7 @@ Partial Public Class dDailytransactions
             ExecuteQuery(strQuery, True)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateChargesDetailsInAcMst", g_modName)
+            Throw LANVOVEXError(ex, "UpdateChargesDetailsInAcMst", g_modName)
         End Try
     End Function
     Public Function GetAmountRecdInNPAAccounts(ByVal pBranchCode As Long, ByVal pTrnDate As Object, Optional ByVal IsNPALive As Boolean = True) As DataTable
@@ -400,7 +400,7 @@ Partial Public Class dDailytransactions
             End If
             Return OpenDataTable(strSQL, "NPARecdAmount")
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAmountRecdInNPAAccounts", g_modName)
+            Throw LANVOVEXError(ex, "GetAmountRecdInNPAAccounts", g_modName)
         End Try
     End Function
 

@@ -120,7 +120,7 @@ Partial Public Class dDailytransactions : Inherits DataCommon
             Return OpenDataTable(strSql, "NPARecdAmount")
 
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetAmountRecdInNPAAccountsWithClg", g_modName)
+            Throw LANVOVEXError(Ex, "GetAmountRecdInNPAAccountsWithClg", g_modName)
         End Try
     End Function
 
@@ -145,7 +145,7 @@ Partial Public Class dDailytransactions : Inherits DataCommon
             strSql &= " order by d.branchcode,d.trndate,d.auto"
             Return OpenDataTable(strSql, "ForexList")
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetListForForexPayment", g_modName)
+            Throw LANVOVEXError(Ex, "GetListForForexPayment", g_modName)
         End Try
     End Function
 
@@ -162,7 +162,7 @@ Partial Public Class dDailytransactions : Inherits DataCommon
             ExecuteQuery(strSql, True, 180)
             Return True
         Catch Ex As Exception
-            Throw VSTLError(Ex, "UpDatePrintedPassBookFlag_Forex", g_modName)
+            Throw LANVOVEXError(Ex, "UpDatePrintedPassBookFlag_Forex", g_modName)
         End Try
     End Function
 
@@ -189,7 +189,7 @@ Partial Public Class dDailytransactions : Inherits DataCommon
             Next
             Return True
         Catch Ex As Exception
-            Throw VSTLError(Ex, "MarkPrintedFlagFromForex_Payment", g_modName)
+            Throw LANVOVEXError(Ex, "MarkPrintedFlagFromForex_Payment", g_modName)
         End Try
     End Function
 
@@ -207,7 +207,7 @@ Partial Public Class dDailytransactions : Inherits DataCommon
 
             Return OpenDataTable(strSql, "CheckSameTrn")
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetAcnoTransInQueHavingSameAmt", g_modName)
+            Throw LANVOVEXError(Ex, "GetAcnoTransInQueHavingSameAmt", g_modName)
         End Try
     End Function
 
@@ -227,7 +227,7 @@ Partial Public Class dDailytransactions : Inherits DataCommon
             End If
             Return OpenDataTable(strSql, "CheckSameTrn")
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetAcnoTransInQueHavingSameAmt", g_modName)
+            Throw LANVOVEXError(Ex, "GetAcnoTransInQueHavingSameAmt", g_modName)
         End Try
     End Function
 
@@ -254,7 +254,7 @@ Partial Public Class dDailytransactions : Inherits DataCommon
 
             Return OpenDataTable(strSql, strTable)
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetBatchNo", g_modName)
+            Throw LANVOVEXError(Ex, "GetBatchNo", g_modName)
         End Try
     End Function
 
@@ -313,7 +313,7 @@ Partial Public Class dDailytransactions : Inherits DataCommon
             Return dtAcno.Rows(0).Item(0)
 
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetCrPLAcnoForLoan_Int_Chg_PenalReversal", g_modName)
+            Throw LANVOVEXError(Ex, "GetCrPLAcnoForLoan_Int_Chg_PenalReversal", g_modName)
         End Try
 
     End Function
@@ -341,7 +341,7 @@ Partial Public Class dDailytransactions : Inherits DataCommon
             lCount = ExecuteQuery(strSql, True, 180)
             If lCount > 0 Then Return True Else Return False
         Catch Ex As Exception
-            Throw VSTLError(Ex, "InsertSBCATODEntry", g_modName)
+            Throw LANVOVEXError(Ex, "InsertSBCATODEntry", g_modName)
         End Try
     End Function
 

@@ -91,7 +91,7 @@ Partial Public Class dDailytransactions
             Dim dtSuspTrn As DataTable = OpenDataTable(sSql, "SuspiciousMark", True)
             Return dtSuspTrn
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToMarkSuspiciousTrans", g_modName, True)
+            Throw LANVOVEXError(ex, "GetListToMarkSuspiciousTrans", g_modName, True)
         End Try
 
     End Function
@@ -107,7 +107,7 @@ Partial Public Class dDailytransactions
             Dim dt As DataTable = OpenDataTable(sSql, "ClearBalanceForLoanMargin", True)
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRSForClearBalanceForLoanMargin", g_modName, True)
+            Throw LANVOVEXError(ex, "GetRSForClearBalanceForLoanMargin", g_modName, True)
         End Try
 
     End Function
@@ -153,7 +153,7 @@ Partial Public Class dDailytransactions
 
             Return OpenDataTable(sSql, dt, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByTokenIdWithBatch", g_modName, True)
+            Throw LANVOVEXError(ex, "GetRecordByTokenIdWithBatch", g_modName, True)
         End Try
 
     End Function
@@ -166,7 +166,7 @@ Partial Public Class dDailytransactions
 
             Return OpenDataTable(sSql, "GetPayOrderBC", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBatchNo", g_modName, True)
+            Throw LANVOVEXError(ex, "GetBatchNo", g_modName, True)
         End Try
 
     End Function
@@ -218,7 +218,7 @@ Partial Public Class dDailytransactions
                 dtCash = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAvailableCash", g_modName, True)
+            Throw LANVOVEXError(ex, "GetAvailableCash", g_modName, True)
         End Try
 
     End Function

@@ -234,7 +234,7 @@ Partial Public Class dDailytransactions
             GetStatementListForMultipleAc = dtStatementList
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetStatementListForMultipleAc", g_modName, True)
+            Throw basGen.LANVOVEXError(ex, "GetStatementListForMultipleAc", g_modName, True)
         Finally
             ' Dropping in Finally also covers the error path, so no table is left behind for
             ' this terminal's next call. The Oracle table is a permanent table, so without

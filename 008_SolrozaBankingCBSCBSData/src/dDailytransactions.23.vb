@@ -28,7 +28,7 @@ Partial Public Class dDailytransactions
 		Catch ex As Exception
 			' Every failure is wrapped with the method and module name and rethrown, so callers
 			' never receive a partial table.
-			Throw VSTLError(ex, "GetRSForLoanAdvRecoveryFromTransferBatch", g_modName)
+			Throw LANVOVEXError(ex, "GetRSForLoanAdvRecoveryFromTransferBatch", g_modName)
 			
 		End Try
 		
@@ -48,7 +48,7 @@ Partial Public Class dDailytransactions
 			GetRSForLoanPrecloserFromTransferBatch = OpenDataTable(strQuery, TableName)
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetRSForLoanPrecloserFromTransferBatch", g_modName)
+			Throw LANVOVEXError(ex, "GetRSForLoanPrecloserFromTransferBatch", g_modName)
 			
 		End Try
 		
@@ -68,7 +68,7 @@ Partial Public Class dDailytransactions
 			GetRSForLoanSubsidyFromTransferBatch = OpenDataTable(strQuery, TableName)
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetRSForLoanSubsidyFromTransferBatch", g_modName)
+			Throw LANVOVEXError(ex, "GetRSForLoanSubsidyFromTransferBatch", g_modName)
 			
 		End Try
 		
@@ -89,7 +89,7 @@ Partial Public Class dDailytransactions
 			GetRSForCPCSTransFromTransferBatch = OpenDataTable(strQuery, TableName)
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetRSForCPCSTransFromTransferBatch", g_modName)
+			Throw LANVOVEXError(ex, "GetRSForCPCSTransFromTransferBatch", g_modName)
 			
 		End Try
 		
@@ -117,7 +117,7 @@ Partial Public Class dDailytransactions
 			GetRsForNewTD_RD = OpenDataTable(strQuery, TableName)
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetRsForNewTD_RD", g_modName)
+			Throw LANVOVEXError(ex, "GetRsForNewTD_RD", g_modName)
 			
 		End Try
 		
@@ -149,7 +149,7 @@ Partial Public Class dDailytransactions
                 InsertTrfBatchInComplete = rsTmp.Rows.Count
             End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "InsertTrfBatchInComplete", g_modName)
+			Throw LANVOVEXError(ex, "InsertTrfBatchInComplete", g_modName)
 		End Try
 	End Function
 	
@@ -158,7 +158,7 @@ Partial Public Class dDailytransactions
 			' This removes every mark for the batch and returns 0 when there was none.
 			DeleteTrfBatchInCompleteEntry = ExecuteQuery("Delete from TrfBatchInComplete where TrfBatchId = " & intTrfBatchID)
 		Catch ex As Exception
-			Throw VSTLError(ex, "DeleteTrfBatchInCompleteEntry", g_modName)
+			Throw LANVOVEXError(ex, "DeleteTrfBatchInCompleteEntry", g_modName)
 		End Try
 	End Function
 	
@@ -181,7 +181,7 @@ Partial Public Class dDailytransactions
 				IsTrfBatchInComplete = False
 			End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "IsTrfBatchInComplete", g_modName)
+			Throw LANVOVEXError(ex, "IsTrfBatchInComplete", g_modName)
 		End Try
 	End Function
 
@@ -219,7 +219,7 @@ Partial Public Class dDailytransactions
                 GetDailyAutoByTDBatchAndVoucherType = 0
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDailyAutoByTDBatchAndVoucherType", g_modName)
+            Throw LANVOVEXError(ex, "GetDailyAutoByTDBatchAndVoucherType", g_modName)
         End Try
     End Function
 	
@@ -237,7 +237,7 @@ Partial Public Class dDailytransactions
 			GetRsForCustPISTransferBatch = OpenDataTable(strQuery, TableName)
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetRsForCustPISTransferBatch", g_modName)
+			Throw LANVOVEXError(ex, "GetRsForCustPISTransferBatch", g_modName)
 		End Try
 		
 	End Function
@@ -256,7 +256,7 @@ Partial Public Class dDailytransactions
 			GetRsForIBIT_TransferBatch = OpenDataTable(strQuery, TableName)
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetRsForIBIT_TransferBatch", g_modName)
+			Throw LANVOVEXError(ex, "GetRsForIBIT_TransferBatch", g_modName)
 		End Try
 		
     End Function
@@ -520,7 +520,7 @@ Partial Public Class dDailytransactions
             ' blnInsert is cleared before the rethrow so that the Finally block rolls back rather
             ' than commits the partial posting.
             blnInsert = False
-            Throw VSTLError(ex, "InsertUpdateBackDatedTrn", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateBackDatedTrn", g_modName)
         Finally
             oRunningNumbers = Nothing
             ' The transaction is committed only when every step succeeded and this is a real
@@ -585,7 +585,7 @@ Partial Public Class dDailytransactions
 
             rsTmp = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextAutoForBackDatedTrn", g_modName)
+            Throw LANVOVEXError(ex, "GetNextAutoForBackDatedTrn", g_modName)
         End Try
     End Function
 

@@ -56,7 +56,7 @@ Partial Public Class dDailytransactions
             strSQLHistory = strSQLHistory & " ORDER BY TrnDate,AcNo"
             Return OpenDataTable(strSQLHistory, "Daily", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDividendAscii", g_modName, True)
+            Throw LANVOVEXError(ex, "GetDividendAscii", g_modName, True)
         End Try
     End Function
 
@@ -450,7 +450,7 @@ Partial Public Class dDailytransactions
             If blnTransBegun Then
                 dbTrans.Rollback()
             End If
-            Throw VSTLError(ex, "Proc_InsertTrans_SP_ForMobileFundsTrf", g_modName, True)
+            Throw LANVOVEXError(ex, "Proc_InsertTrans_SP_ForMobileFundsTrf", g_modName, True)
 
         Finally
             If Not IsNothing(CN) Then
@@ -512,7 +512,7 @@ Partial Public Class dDailytransactions
             dtList = OpenDataTable(strSQL.ToString, "", True)
             Return dtList
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLoanDisbursementList", g_modName, True)
+            Throw LANVOVEXError(ex, "GetLoanDisbursementList", g_modName, True)
         End Try
     End Function
 
@@ -534,7 +534,7 @@ Partial Public Class dDailytransactions
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "UpdateTransactionAmountForLoanServiceCharge", g_modName, True)
+            Throw LANVOVEXError(ex, "UpdateTransactionAmountForLoanServiceCharge", g_modName, True)
 
         End Try
     End Function
@@ -552,7 +552,7 @@ Partial Public Class dDailytransactions
             DeleteServiceChgVoucherForTransfer = True
         Catch ex As Exception
 
-            Throw VSTLError(ex, "DeleteServiceChgVoucherForTransfer", g_modName, True)
+            Throw LANVOVEXError(ex, "DeleteServiceChgVoucherForTransfer", g_modName, True)
 
         End Try
     End Function
@@ -581,7 +581,7 @@ Partial Public Class dDailytransactions
             End If
             Return ireturnValue
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDisbursementChargesAmount", g_modName, True)
+            Throw LANVOVEXError(ex, "GetDisbursementChargesAmount", g_modName, True)
         End Try
 
 

@@ -381,7 +381,7 @@ NoInter:
             If bInsertSPTran = True Then
                 tnSP.Rollback()
             End If
-            Throw VSTLError(ex, "Proc_InsertTrans_SP_ForP@^^!R@!R", g_modName, True)
+            Throw LANVOVEXError(ex, "Proc_InsertTrans_SP_ForP@^^!R@!R", g_modName, True)
         Finally
             ' The connection is closed on every path, including the Return False exits, which
             ' rolled back first.
@@ -420,7 +420,7 @@ NoInter:
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsReceivableAccounting", g_modName, True)
+            Throw LANVOVEXError(ex, "IsReceivableAccounting", g_modName, True)
         End Try
 
 
@@ -443,7 +443,7 @@ NoInter:
             ExecuteQuery(sqlStr.ToString, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "AcknowledgeDailyTrans", g_modName, True)
+            Throw LANVOVEXError(ex, "AcknowledgeDailyTrans", g_modName, True)
         End Try
     End Function
 
@@ -454,7 +454,7 @@ NoInter:
         Try
             GetAccountCountForTransferOfDailTransactions = ExecuteScalar(" Select Count(AcNo) From DailyTransactions Where BranchCode = " & iBranch & " And AcNo = " & iAcNo & " And TDBatchNumber = " & iTDBatchNumber & " And CrDr = 6 ", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDisbursementChargesAmount", g_modName, True)
+            Throw LANVOVEXError(ex, "GetDisbursementChargesAmount", g_modName, True)
         End Try
     End Function
 
@@ -472,7 +472,7 @@ NoInter:
                                    " and Auto in (" & ToAutoNumberList(sAutoNoList) & ")"
             iCnt = ExecuteQuery(sqlstr, True, 180)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateDenominationFlagAndCashierAuto", g_modName, True)
+            Throw LANVOVEXError(ex, "UpdateDenominationFlagAndCashierAuto", g_modName, True)
         End Try
     End Function
 
@@ -513,7 +513,7 @@ NoInter:
                      "and chequeno =" & pChequeNo
             iCnt = ExecuteQuery(sqlstr, True, 180)
         Catch ex As Exception
-            Throw VSTLError(ex, "updateForwardintChqDetails", g_modName, True)
+            Throw LANVOVEXError(ex, "updateForwardintChqDetails", g_modName, True)
         End Try
 
     End Function
@@ -548,7 +548,7 @@ NoInter:
                 iCnt = ExecuteQuery(sqlstr, True, 180)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "updateDepositMasterForFwdIntChq", g_modName, True)
+            Throw LANVOVEXError(ex, "updateDepositMasterForFwdIntChq", g_modName, True)
         Finally
             dt = Nothing
         End Try
@@ -570,7 +570,7 @@ NoInter:
 
             iCnt = ExecuteQuery(sqlstr, True, 180)
         Catch ex As Exception
-            Throw VSTLError(ex, "updateCFATransactionForDelete", g_modName, True)
+            Throw LANVOVEXError(ex, "updateCFATransactionForDelete", g_modName, True)
         End Try
     End Function
 
@@ -592,7 +592,7 @@ NoInter:
             sqlStr.Append("and authorised = 1  and (denominationflag=0  or denominationflag is null)and vouchertype <> 1038")
             ExecuteQuery(sqlStr.ToString, True, 180)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateDenominationFlag", g_modName, True)
+            Throw LANVOVEXError(ex, "UpdateDenominationFlag", g_modName, True)
         Finally
             sqlStr = Nothing
         End Try
@@ -616,7 +616,7 @@ NoInter:
             ExecuteQuery(sqlStr.ToString, True, 180)
             UpdateAccountMastForInd7Int = True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateChargesDetailsInAcMst", g_modName, True)
+            Throw LANVOVEXError(ex, "UpdateChargesDetailsInAcMst", g_modName, True)
         Finally
             sqlStr = Nothing
         End Try

@@ -26,7 +26,7 @@ Partial Public Class dDailytransactions
             ExecuteQuery(comm.ToString, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateChargesDetailsInAcMst", g_modName, True)
+            Throw LANVOVEXError(ex, "UpdateChargesDetailsInAcMst", g_modName, True)
         Finally
             comm = Nothing
         End Try
@@ -41,7 +41,7 @@ Partial Public Class dDailytransactions
             End If
             ExecuteQuery(" Update DailyTransactions Set Supervisor = " & iSupervisor & " Where Auto In (" & iRecNo & ")", True, 180)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateValidTransactions", g_modName, True)
+            Throw LANVOVEXError(ex, "UpdateValidTransactions", g_modName, True)
         End Try
     End Function
     Public Function UpdateValidTransactionsWithTDBatchNumber(ByVal iRecNo As String, ByVal iSupervisor As Integer) As Boolean
@@ -53,7 +53,7 @@ Partial Public Class dDailytransactions
             End If
             ExecuteQuery(" Update DailyTransactions Set Supervisor = " & iSupervisor & " Where TDBatchNumber In (" & iRecNo & ")", True, 180)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateValidTransactions", g_modName, True)
+            Throw LANVOVEXError(ex, "UpdateValidTransactions", g_modName, True)
         End Try
     End Function
 
@@ -63,7 +63,7 @@ Partial Public Class dDailytransactions
             ' without a WHERE of its own.
             Return OpenDataTable(dbHelper.GetSelectQuery("BackDatedTrans") & " where AutoNo=" & pAutoNo, "BackDatedTrans", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBackDateTransRecord", g_modName, True)
+            Throw LANVOVEXError(ex, "GetBackDateTransRecord", g_modName, True)
         End Try
     End Function
 
@@ -73,14 +73,14 @@ Partial Public Class dDailytransactions
             Dim objData As Object = ExecuteScalar(sql, True)
 
             ' No matching row and a NULL IsApproved both come back as 0. A stored value outside
-            ' 0-255 makes CByte throw, and the error is rethrown through VSTLError.
+            ' 0-255 makes CByte throw, and the error is rethrown through LANVOVEXError.
             If IsNothing(objData) = True Or IsDBNull(objData) = True Then
                 Return 0
             Else
                 Return CByte(CInt(objData))
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsBackdatedTrnApproved", g_modName, True)
+            Throw LANVOVEXError(ex, "IsBackdatedTrnApproved", g_modName, True)
         End Try
     End Function
 
@@ -90,7 +90,7 @@ Partial Public Class dDailytransactions
             ' A NULL Authorised counts as unauthorised, so such rows are listed for approval.
             Return OpenDataTable(dbHelper.GetSelectQuery("BackDatedTrans") & " Where " & GetIsNullForSQL() & "(Authorised,0) = 0", "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForBackDateTrnAutho", g_modName, True)
+            Throw LANVOVEXError(ex, "GetListForBackDateTrnAutho", g_modName, True)
         End Try
     End Function
 
@@ -98,7 +98,7 @@ Partial Public Class dDailytransactions
         Try
             Return UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "PassRejectBackDatedTrn", g_modName, True)
+            Throw LANVOVEXError(ex, "PassRejectBackDatedTrn", g_modName, True)
         End Try
     End Function
     Public Function UpdateTransactionAmountByTDBatchNumber(ByVal lngScrollID As Long, ByVal intBranchcode As Integer) As Boolean
@@ -131,7 +131,7 @@ Partial Public Class dDailytransactions
             ExecuteQuery(sql.ToString, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateTransactionAmountByTDBatchNumber", g_modName, True)
+            Throw LANVOVEXError(ex, "UpdateTransactionAmountByTDBatchNumber", g_modName, True)
         Finally
             sql = Nothing
         End Try
@@ -146,7 +146,7 @@ Partial Public Class dDailytransactions
             " and scrollid = " & iBatchID & " and status = 0 and authorised = 0 and vouchertype=" & 1076 & ""
             Return OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRsForPensionPaymentTransferBatch", g_modName, True)
+            Throw LANVOVEXError(ex, "GetRsForPensionPaymentTransferBatch", g_modName, True)
         End Try
     End Function
 
@@ -158,7 +158,7 @@ Partial Public Class dDailytransactions
             strSQL = dbHelper.GetSelectQuery("BranchCashLimit") & " where branchcode = " & pBranchCode & " and UPPER(CurrencyCode)='" & pCurrencyCode.ToString().ToUpper().Replace("'", "''") & "'"
             Return OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBranchCashLimits", g_modName, True)
+            Throw LANVOVEXError(ex, "GetBranchCashLimits", g_modName, True)
         End Try
     End Function
     Public Function updateForwardintChqDetailsByDepAcno(ByVal pTrnDate As Date, ByVal pAcno As Double, ByVal pChequeNo As Integer, ByVal pOpr As Integer, ByVal pDepno As Integer) As Short
@@ -178,7 +178,7 @@ Partial Public Class dDailytransactions
             RecsEffected = ExecuteQuery(lcommandtxt, True, 180)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "updateForwardintChqDetailsByDepAcno", g_modName, True)
+            Throw LANVOVEXError(ex, "updateForwardintChqDetailsByDepAcno", g_modName, True)
         End Try
 
     End Function
@@ -207,7 +207,7 @@ Partial Public Class dDailytransactions
                 RecsEffected = ExecuteQuery(qry, True, 180)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "updateDepositMasterForFwdIntChqByDepAcno", g_modName, True)
+            Throw LANVOVEXError(ex, "updateDepositMasterForFwdIntChqByDepAcno", g_modName, True)
         Finally
             rstForwardIntChq = Nothing
         End Try
@@ -225,7 +225,7 @@ Partial Public Class dDailytransactions
             Return OpenDataTable(strSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRiskCategoryLimitExceededAcs", g_modName, True)
+            Throw LANVOVEXError(ex, "GetRiskCategoryLimitExceededAcs", g_modName, True)
         End Try
     End Function
 
@@ -236,7 +236,7 @@ Partial Public Class dDailytransactions
             Dim str As String = "Update dailytransactions set amount=amount + " & decAmount & " where auto =" & lngGlTrnAuto
             ExecuteQuery(str, True, 180)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateGlTrnasctions", g_modName, True)
+            Throw LANVOVEXError(ex, "UpdateGlTrnasctions", g_modName, True)
         End Try
     End Function
     Public Function GetRSForLoanFromTrnDeletionForCash(ByVal iBranchCode As Double, ByVal iBatchID As Integer) As DataTable
@@ -251,7 +251,7 @@ Partial Public Class dDailytransactions
             Return OpenDataTable(strSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRSForLoanFromTrnDeletionForCash", g_modName, True)
+            Throw LANVOVEXError(ex, "GetRSForLoanFromTrnDeletionForCash", g_modName, True)
         End Try
     End Function
     Public Function GetListForDenominationPrint(ByVal lgBranchId As Integer, Optional ByRef pCurrencyCode As String = "", Optional ByVal pAutoNo As Integer = 0, _
@@ -346,7 +346,7 @@ Partial Public Class dDailytransactions
             strTemp = strTemp & " and d.vouchertype <> 1038 order by auto"
             Return OpenDataTable(strTemp, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForDenominationEntry", g_modName, True)
+            Throw LANVOVEXError(ex, "GetListForDenominationEntry", g_modName, True)
         End Try
     End Function
     Public Function getNoofUnTalliedBatchForTrf(Optional ByVal intBranchcode As Integer = 0) As DataTable
@@ -357,7 +357,7 @@ Partial Public Class dDailytransactions
             sql = sql & " group by transactioncode "
             Return OpenDataTable(sql, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "getNoofUnTalliedBatchForTrf", g_modName, True)
+            Throw LANVOVEXError(ex, "getNoofUnTalliedBatchForTrf", g_modName, True)
         End Try
     End Function
     Public Function getNoofUnTalliedBatchForCash(Optional ByVal intBranchcode As Integer = 0) As DataTable
@@ -367,7 +367,7 @@ Partial Public Class dDailytransactions
             sql = sql & " group by transactioncode "
             Return OpenDataTable(sql, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "getNoofUnTalliedBatchForCash", g_modName, True)
+            Throw LANVOVEXError(ex, "getNoofUnTalliedBatchForCash", g_modName, True)
         End Try
     End Function
     Public Function getNoofUnTalliedBatchForInterBranchGLAccount(Optional ByVal intBranchcode As Integer = 0) As DataTable
@@ -377,7 +377,7 @@ Partial Public Class dDailytransactions
             sql = sql & " group by transactioncode "
             Return OpenDataTable(sql, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "getNoofUnTalliedBatchForInterBranchAccount", g_modName, True)
+            Throw LANVOVEXError(ex, "getNoofUnTalliedBatchForInterBranchAccount", g_modName, True)
         End Try
     End Function
     Public Function getNoofUnTalliedBatchForNostroGLAccount(Optional ByVal intBranchcode As Integer = 0) As DataTable
@@ -387,7 +387,7 @@ Partial Public Class dDailytransactions
             sql = sql & " group by transactioncode "
             Return OpenDataTable(sql, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "getNoofUnTalliedBatchForNostroGLAccount", g_modName, True)
+            Throw LANVOVEXError(ex, "getNoofUnTalliedBatchForNostroGLAccount", g_modName, True)
         End Try
     End Function
 
@@ -407,7 +407,7 @@ Partial Public Class dDailytransactions
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsNewRDAutho", g_modName, True)
+            Throw LANVOVEXError(ex, "IsNewRDAutho", g_modName, True)
         End Try
     End Function
 
@@ -419,7 +419,7 @@ Partial Public Class dDailytransactions
             " and scrollid = " & iBatchID & " and status = 0 and authorised = 0 and vouchertype=" & 9
             Return OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRsForUtilityReceiptTransferBatch", g_modName, True)
+            Throw LANVOVEXError(ex, "GetRsForUtilityReceiptTransferBatch", g_modName, True)
         End Try
     End Function
 #End Region

@@ -289,8 +289,8 @@ Partial Public Class dDailytransactions
             Return True
         Catch Exc As Exception
             ' The wrapped exception carries this method's name and g_modName, and whatever
-            ' VSTLError returns is thrown.
-            Throw (VSTLError(Exc, "Proc_InsertOfflineTrans_SP", g_modName, True))
+            ' LANVOVEXError returns is thrown.
+            Throw (LANVOVEXError(Exc, "Proc_InsertOfflineTrans_SP", g_modName, True))
         Finally
             ' Clearing these variables drops only this method's references. The connection and
             ' transaction stay with the caller.

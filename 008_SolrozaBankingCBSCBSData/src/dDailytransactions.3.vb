@@ -565,9 +565,9 @@ GetTheAmount:
 
             GetListForPartyStatement = dtMonthlyTrn
         Catch ex As Exception
-            ' VSTLError wraps and rethrows the exception, and Finally still drops the scratch
+            ' LANVOVEXError wraps and rethrows the exception, and Finally still drops the scratch
             ' table.
-            Throw VSTLError(ex, "GetListForPartyStatement", g_modName, True)
+            Throw LANVOVEXError(ex, "GetListForPartyStatement", g_modName, True)
         Finally
             ' Scratch-table cleanup runs on every exit, including errors. On Oracle the scratch
             ' table is a permanent table, so skipping this would leave one behind per call. Trim

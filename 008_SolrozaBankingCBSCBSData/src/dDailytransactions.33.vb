@@ -957,7 +957,7 @@ AlertEntry:
             End If
         Catch ex As Exception
             ' A rollback runs only when a transaction is open and uncommitted, and a rollback
-            ' failure is added to ErrorStr. The original error is rethrown through VSTLError, so
+            ' failure is added to ErrorStr. The original error is rethrown through LANVOVEXError, so
             ' callers get an exception rather than False.
             blnSucessfull = False
             If bolTransObjOpen Then
@@ -967,7 +967,7 @@ AlertEntry:
                     pobjDB.ErrorStr += " Rollback of Trans OBJ failed Step - 48" & ex1.ToString
                 End Try
             End If
-            Throw VSTLError(ex, "CreateATMTransThroughSP", g_modName, True)
+            Throw LANVOVEXError(ex, "CreateATMTransThroughSP", g_modName, True)
         Finally
             ' strMsg is appended to ErrorStr on every exit, including success, so a non-empty
             ' ErrorStr does not mean failure. The Boolean result, or a thrown exception, is the

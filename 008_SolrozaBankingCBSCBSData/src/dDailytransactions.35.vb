@@ -343,7 +343,7 @@ Partial Public Class dDailytransactions
             pobjDB.ErrorStr &= "  Error: " & dbErrorMsg & " Result ID: " & iResult.ToString & " :Details:" & ex.ToString
             ' Failures reach the caller as an exception after the log text is appended, never as a
             ' False result.
-            Throw VSTLError(ex, "CreateATMOnlineTransThroughSP", g_modName, True)
+            Throw LANVOVEXError(ex, "CreateATMOnlineTransThroughSP", g_modName, True)
         Finally
             cmSP = Nothing
             cmOracleSP = Nothing

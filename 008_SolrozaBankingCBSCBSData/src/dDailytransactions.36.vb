@@ -26,7 +26,7 @@ Partial Public Class dDailytransactions
                 Return 0
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMarginAmountForRefAcno", g_modName, True)
+            Throw LANVOVEXError(ex, "GetMarginAmountForRefAcno", g_modName, True)
         End Try
     End Function
 
@@ -188,7 +188,7 @@ Partial Public Class dDailytransactions
             dt = OpenDataTable(sQuery, TableName, True)
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetStatementListForMultipleAcFreqWise", g_modName, True)
+            Throw LANVOVEXError(ex, "GetStatementListForMultipleAcFreqWise", g_modName, True)
         Finally
             ' The work table is dropped on success and on failure. The returned DataTable has
             ' already been filled by then.
@@ -354,7 +354,7 @@ Partial Public Class dDailytransactions
         Catch ex As Exception
             ' Errors are not rethrown here. Their text is added to poutErrMsg and the caller gets
             ' False.
-            basGen.VSTLError(ex, "MakeEntryInAlertPool", g_modName, True)
+            basGen.LANVOVEXError(ex, "MakeEntryInAlertPool", g_modName, True)
             poutErrMsg = poutErrMsg & Err.Description
             Return False
         Finally
@@ -472,7 +472,7 @@ Partial Public Class dDailytransactions
 
         Catch ex As Exception
             ' Errors are wrapped and rethrown, unlike in the alert method.
-            Throw VSTLError(ex, "CheckSecureUnSecureAndCustomerShareLimit", g_modName, True)
+            Throw LANVOVEXError(ex, "CheckSecureUnSecureAndCustomerShareLimit", g_modName, True)
         End Try
     End Function
 

@@ -140,7 +140,7 @@ Partial Public Class dDailytransactions
 
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, m_MthdName, g_modName, True)
+            Throw LANVOVEXError(ex, m_MthdName, g_modName, True)
         Finally
 
             strSQL = Nothing
@@ -173,7 +173,7 @@ Partial Public Class dDailytransactions
 
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, m_MthdName, g_modName, True)
+            Throw LANVOVEXError(ex, m_MthdName, g_modName, True)
         End Try
     End Function
     '-------------------------------PassingSummary(BranchWise)-------------------------------------'
@@ -208,7 +208,7 @@ Partial Public Class dDailytransactions
 
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, m_MthdName, g_modName, True)
+            Throw LANVOVEXError(ex, m_MthdName, g_modName, True)
         End Try
     End Function
     '-------------------------------------------------------------------
@@ -231,7 +231,7 @@ Partial Public Class dDailytransactions
 
             Return OpenDataTable(sql, dt, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, m_MthdName, g_modName, True)
+            Throw LANVOVEXError(ex, m_MthdName, g_modName, True)
         End Try
     End Function
     Public Function GetListForMultipleDepTakenFromCashier(ByVal iBranchId As Integer, ByVal vTrnDate As Object, ByVal lngCashierAuto As Integer, ByRef TrnAuthoStat As EnumClass.TransactionAuthoriseEnum) As DataTable
@@ -247,7 +247,7 @@ Partial Public Class dDailytransactions
             sql += " order by d.auto"
             Return OpenDataTable(sql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, m_MthdName, g_modName, True)
+            Throw LANVOVEXError(ex, m_MthdName, g_modName, True)
         End Try
     End Function
     Public Function GetUnTalliedTransferBatchLst(ByVal lgBranchId As Integer) As DataTable
@@ -290,7 +290,7 @@ Partial Public Class dDailytransactions
 
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, m_MthdName, g_modName, True)
+            Throw LANVOVEXError(ex, m_MthdName, g_modName, True)
         End Try
     End Function
     Public Function GetAutoNoListByScrollID(ByVal vTrnDate As Date, ByVal lgBranchId As Integer, ByVal lgScrollID As Integer, ByVal tAuthoStat As EnumClass.TransactionAuthoriseEnum, Optional ByVal blnExcludeInterestApp As Boolean = False) As DataTable
@@ -329,7 +329,7 @@ Partial Public Class dDailytransactions
             ' rows match.
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, m_MthdName, g_modName, True)
+            Throw LANVOVEXError(ex, m_MthdName, g_modName, True)
         End Try
     End Function
     Public Function GetAutoNoListByScrollIDFORGLPLApproval(ByVal vTrnDate As Date, ByVal lgBranchId As Integer, ByVal lgScrollID As Integer, ByVal tAuthoStat As EnumClass.TransactionAuthoriseEnum, Optional ByVal blnExcludeInterestApp As Boolean = False) As DataTable
@@ -357,7 +357,7 @@ Partial Public Class dDailytransactions
 
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, m_MthdName, g_modName, True)
+            Throw LANVOVEXError(ex, m_MthdName, g_modName, True)
         End Try
     End Function
     Public Function GetAutoNoListByTDBatchNumber(ByVal vTrnDate As Date, ByVal lgBranchId As Integer, ByVal lgTDBatchNumber As Integer, ByVal tAuthoStat As EnumClass.TransactionAuthoriseEnum, ByVal OnlyDeletedRecords As Boolean, Optional ByVal blnExcludeInterestApp As Boolean = False) As DataTable
@@ -389,7 +389,7 @@ Partial Public Class dDailytransactions
             Return OpenDataTable(sql, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, m_MthdName, g_modName, True)
+            Throw LANVOVEXError(ex, m_MthdName, g_modName, True)
         End Try
     End Function
 End Class

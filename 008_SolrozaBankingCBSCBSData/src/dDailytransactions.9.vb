@@ -78,7 +78,7 @@ Partial Public Class dDailytransactions
         Catch Ex As Exception
             ' Failures are rethrown, wrapped with the method and module names, rather than
             ' reported as False.
-            Throw VSTLError(Ex, "StoreDepositDetailsBeforeUpdate", g_modName, True)
+            Throw LANVOVEXError(Ex, "StoreDepositDetailsBeforeUpdate", g_modName, True)
         End Try
     End Function
 
@@ -102,7 +102,7 @@ Partial Public Class dDailytransactions
             ExecuteQuery(lSQL, True, 180)
             Return True
         Catch Ex As Exception
-            Throw VSTLError(Ex, "InsertEntryInTrnPassBook", g_modName, True)
+            Throw LANVOVEXError(Ex, "InsertEntryInTrnPassBook", g_modName, True)
         End Try
     End Function
     '************************************************************************************
@@ -140,7 +140,7 @@ Partial Public Class dDailytransactions
             ExecuteQuery(lSQL, True, 180)
             Return True
         Catch Ex As Exception
-            Throw VSTLError(Ex, "InsertTransferBatchRecordsInTrnPassBook", g_modName, True)
+            Throw LANVOVEXError(Ex, "InsertTransferBatchRecordsInTrnPassBook", g_modName, True)
         End Try
     End Function
 #End Region

@@ -22,7 +22,7 @@ Public Class dDelChnlAccessLog
 
             Return OpenDataTable(qry, dt, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
 
         End Try
     End Function
@@ -45,7 +45,7 @@ Public Class dDelChnlAccessLog
             InsertUpdateRecord = UpdateDataTable(dt, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 End Class

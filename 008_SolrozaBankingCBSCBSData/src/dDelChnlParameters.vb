@@ -23,7 +23,7 @@ Public Class dDelChnlParameters
             Return OpenDataTable(qry, dt, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
 
         End Try
     End Function
@@ -41,7 +41,7 @@ Public Class dDelChnlParameters
             InsertUpdateRecord = UpdateDataTable(dt, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
 
         End Try
     End Function

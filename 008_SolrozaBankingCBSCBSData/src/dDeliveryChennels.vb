@@ -6,14 +6,14 @@ Imports Solroza.Banking.CBS.Enums
 
 ''' <summary>
 ''' Queries for the delivery channels. SQL text is built per database type (DBType 2 takes the
-''' Oracle syntax in most methods), and every failure is rethrown through VSTLError with the method
+''' Oracle syntax in most methods), and every failure is rethrown through LANVOVEXError with the method
 ''' name and gModuleName.
 ''' </summary>
 Public Class dDeliveryChennels
     Inherits DataCommon
 
     ''' <summary>
-    ''' This name is passed to VSTLError so wrapped exceptions identify this class.
+    ''' This name is passed to LANVOVEXError so wrapped exceptions identify this class.
     ''' </summary>
     Protected Const gModuleName As String = "Solroza.Banking.CBS.CBSData.dDeliveryChennels"
     Protected Const TableName As String = "DeliveryChennels"
@@ -40,7 +40,7 @@ Public Class dDeliveryChennels
                     strSQL = "Select Name,Address1,Address2,Address3,City,State,Pin,Phone1,Phone2,Holiday,TimeSting, Code From BranchMaster "
                 Else
                     ' CLng puts only a number into the SQL. A non-numeric pCityID throws, and the
-                    ' exception is wrapped by VSTLError. A fractional value is rounded to even, so
+                    ' exception is wrapped by LANVOVEXError. A fractional value is rounded to even, so
                     ' "12.5" becomes 12.
                     strSQL = "Select Name,Address1,Address2,Address3,City,State,Pin,Phone1,Phone2,Holiday,TimeSting, Code From BranchMaster where CityCode = " & CLng(pCityID)
                 End If
@@ -59,7 +59,7 @@ Public Class dDeliveryChennels
             End If
             GetDD_POBranchList = OpenDataTable(strSQL, dt, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDD_POBranchList", gModuleName)
+            Throw LANVOVEXError(ex, "GetDD_POBranchList", gModuleName)
         End Try
 
     End Function
@@ -77,7 +77,7 @@ Public Class dDeliveryChennels
             End If
             GetATMList = OpenDataTable(strSQL, dt, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetATMList", gModuleName)
+            Throw LANVOVEXError(ex, "GetATMList", gModuleName)
         End Try
 
     End Function
@@ -93,7 +93,7 @@ Public Class dDeliveryChennels
             End If
             GetPhoneMobileBankNos = OpenDataTable(strSQL, dt, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPhoneMobileBankNos", gModuleName)
+            Throw LANVOVEXError(ex, "GetPhoneMobileBankNos", gModuleName)
         End Try
 
     End Function
@@ -104,7 +104,7 @@ Public Class dDeliveryChennels
             strSQL = "Select Code,Descr,Margin, MaxAmountPerAc From SecurityNature Order by Descr"
             GetSecuritywiseMargins = OpenDataTable(strSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSecuritywiseMargins", gModuleName)
+            Throw LANVOVEXError(ex, "GetSecuritywiseMargins", gModuleName)
         End Try
 
     End Function
@@ -115,7 +115,7 @@ Public Class dDeliveryChennels
             strSQL = dbHelper.GetSelectQuery("Purpose") & " Order by Descr"
             GetLoanPurposeList = OpenDataTable(strSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLoanPurposeList", gModuleName)
+            Throw LANVOVEXError(ex, "GetLoanPurposeList", gModuleName)
         End Try
 
     End Function
@@ -131,7 +131,7 @@ Public Class dDeliveryChennels
             End If
             GetForexRates = OpenDataTable(strSQL, dt, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLoanPurposeList", gModuleName)
+            Throw LANVOVEXError(ex, "GetLoanPurposeList", gModuleName)
         End Try
 
     End Function
@@ -148,7 +148,7 @@ Public Class dDeliveryChennels
             End If
             GetGovtUtilAcList = OpenDataTable(strSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLoanPurposeList", gModuleName)
+            Throw LANVOVEXError(ex, "GetLoanPurposeList", gModuleName)
         End Try
 
     End Function
@@ -268,7 +268,7 @@ Public Class dDeliveryChennels
             End If
             GetLastFiveTrn = ValueStr
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLastFiveTrn", gModuleName)
+            Throw LANVOVEXError(ex, "GetLastFiveTrn", gModuleName)
         Finally
             objParameters = Nothing
         End Try
@@ -322,7 +322,7 @@ Public Class dDeliveryChennels
             End If
             GetPartyStatement = OpenDataTable(strSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPartyStatement", gModuleName)
+            Throw LANVOVEXError(ex, "GetPartyStatement", gModuleName)
         End Try
 
     End Function
@@ -407,7 +407,7 @@ Public Class dDeliveryChennels
             dtChqPaid = Nothing
             dtChqStopPay = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetChequeStatus", gModuleName)
+            Throw LANVOVEXError(ex, "GetChequeStatus", gModuleName)
         End Try
 
     End Function
@@ -457,7 +457,7 @@ Public Class dDeliveryChennels
                 StopPayCheque = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "StopPayCheque", gModuleName)
+            Throw LANVOVEXError(ex, "StopPayCheque", gModuleName)
         End Try
     End Function
 
@@ -483,7 +483,7 @@ Public Class dDeliveryChennels
             End If
             GetOutstandingBills = OpenDataTable(strSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOutstandingBills", gModuleName)
+            Throw LANVOVEXError(ex, "GetOutstandingBills", gModuleName)
         End Try
 
     End Function
@@ -508,7 +508,7 @@ Public Class dDeliveryChennels
             End If
             GetLastDepDetails = OpenDataTable(StrSql, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLastDepDetails", gModuleName)
+            Throw LANVOVEXError(ex, "GetLastDepDetails", gModuleName)
         End Try
 
     End Function
@@ -521,7 +521,7 @@ Public Class dDeliveryChennels
                     " where DebitAcNo = " & pAcno
             GetSIRecords = OpenDataTable(StrSql, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSIRecords", gModuleName)
+            Throw LANVOVEXError(ex, "GetSIRecords", gModuleName)
         End Try
 
     End Function
@@ -542,7 +542,7 @@ Public Class dDeliveryChennels
             GetDepAccounts = dtAccounts
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDepAccounts", gModuleName)
+            Throw LANVOVEXError(ex, "GetDepAccounts", gModuleName)
         End Try
 
     End Function
@@ -704,7 +704,7 @@ Public Class dDeliveryChennels
             GetChequeStatusByCustID = toReturn.ToString()
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetChequeStatusByCustID", gModuleName)
+            Throw LANVOVEXError(ex, "GetChequeStatusByCustID", gModuleName)
         Finally
             ' The return value was already taken from ToString, and .NET strings are immutable.
             ' Clearing the builder here does not change the string handed back.
@@ -822,7 +822,7 @@ Public Class dDeliveryChennels
             objParameters = Nothing
             GetLastFiveTrnForATM = ValueStr
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLastFiveTrnForATM", gModuleName)
+            Throw LANVOVEXError(ex, "GetLastFiveTrnForATM", gModuleName)
         End Try
 
     End Function
@@ -939,7 +939,7 @@ Public Class dDeliveryChennels
             End If
             GetLastFiveTPTTransactions = ValueStr
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLastFiveTPTTransactions", gModuleName)
+            Throw LANVOVEXError(ex, "GetLastFiveTPTTransactions", gModuleName)
         End Try
     End Function
 
@@ -1028,7 +1028,7 @@ Public Class dDeliveryChennels
             End If
             GetLastFiveATMTransactions = ValueStr
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLastFiveATMTransactions", gModuleName)
+            Throw LANVOVEXError(ex, "GetLastFiveATMTransactions", gModuleName)
         End Try
     End Function
 
@@ -1113,7 +1113,7 @@ Public Class dDeliveryChennels
             End If
             GetLastFiveCreditCardTransactions = ValueStr
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLastFiveCreditCardTransactions", gModuleName)
+            Throw LANVOVEXError(ex, "GetLastFiveCreditCardTransactions", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -1191,7 +1191,7 @@ Public Class dDeliveryChennels
             ' auto, entrytime, chequenumber, currencycode and cracno.
             Return dtTempTrn
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLastFiveTPTTransactionsTable", gModuleName)
+            Throw LANVOVEXError(ex, "GetLastFiveTPTTransactionsTable", gModuleName)
         End Try
     End Function
 

@@ -27,7 +27,7 @@ Public Class dDepositRatePatternFixedFloat
             Dim sQuery As String = "select *from DepositRatePatternFixedFloat where month =" + CStr(intMonth)
             GetListByMonth = OpenDataTable(sQuery)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetListByMonth", gModuleName)
+            Throw LANVOVEXError(exp, "GetListByMonth", gModuleName)
         End Try
 
     End Function
@@ -37,7 +37,7 @@ Public Class dDepositRatePatternFixedFloat
             Dim sQuery As String = "select * from DepositRatePatternFixedFloat where code =" + CStr(intcode)
             GetRecord = OpenDataTable(sQuery)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecord", gModuleName)
+            Throw LANVOVEXError(exp, "GetRecord", gModuleName)
         End Try
 
     End Function
@@ -71,7 +71,7 @@ Public Class dDepositRatePatternFixedFloat
             getListforRateChange = OpenDataTable(sQuery)
 
         Catch exp As Exception
-            Throw VSTLError(exp, "getListforRateChange", gModuleName)
+            Throw LANVOVEXError(exp, "getListforRateChange", gModuleName)
         End Try
 
     End Function
@@ -109,7 +109,7 @@ Public Class dDepositRatePatternFixedFloat
 
 
         Catch exp As Exception
-            Throw VSTLError(exp, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(exp, "InsertUpdateRecord", gModuleName)
         End Try
 
     End Function
@@ -127,7 +127,7 @@ Public Class dDepositRatePatternFixedFloat
             GetList = OpenDataTable(sQuery, TableName)
 
         Catch exp As Exception
-            Throw VSTLError(exp, "GetList", gModuleName)
+            Throw LANVOVEXError(exp, "GetList", gModuleName)
         End Try
 
     End Function
@@ -144,7 +144,7 @@ Public Class dDepositRatePatternFixedFloat
             ExecuteQuery(sQuery)
             DeleteRecord = True
         Catch exp As Exception
-            Throw VSTLError(exp, "DeleteRecord", gModuleName)
+            Throw LANVOVEXError(exp, "DeleteRecord", gModuleName)
         End Try
 
     End Function
@@ -157,7 +157,7 @@ Public Class dDepositRatePatternFixedFloat
         Try
             GetNextLoanFixedRateAuto = GetNextAutoNo("DepositRatePatternFixedFloat", "Code")
         Catch exp As Exception
-            Throw VSTLError(exp, "GetNextLoanFixedRateAuto", gModuleName)
+            Throw LANVOVEXError(exp, "GetNextLoanFixedRateAuto", gModuleName)
         End Try
 
     End Function
@@ -172,7 +172,7 @@ Public Class dDepositRatePatternFixedFloat
             GetLoanFixedRateList = OpenDataTable(sQuery, TableName)
 
         Catch exp As Exception
-            Throw VSTLError(exp, "GetLoanFixedRateList", gModuleName)
+            Throw LANVOVEXError(exp, "GetLoanFixedRateList", gModuleName)
         End Try
 
     End Function

@@ -16,7 +16,7 @@ Public Class dDepositTransactions
 
     ''' <summary>
     ''' A non-blank sQuery replaces the batch filter, and the key arguments are then ignored.
-    ''' Passing Nothing for sQuery makes Trim throw, and the error is rethrown through VSTLError.
+    ''' Passing Nothing for sQuery makes Trim throw, and the error is rethrown through LANVOVEXError.
     ''' </summary>
     Public Function GetRecord(ByVal pBranchId As Integer, ByVal pTrnDate As Date, ByVal pTDBatchNumber As Integer,
                                 Optional ByRef sQuery As String = "", Optional ByVal dt As DataTable = Nothing) As DataTable
@@ -34,7 +34,7 @@ Public Class dDepositTransactions
 
 
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecord", gModuleName)
+            Throw LANVOVEXError(exp, "GetRecord", gModuleName)
         End Try
 
     End Function
@@ -59,7 +59,7 @@ Public Class dDepositTransactions
 
 
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecordByDepAcNo", gModuleName)
+            Throw LANVOVEXError(exp, "GetRecordByDepAcNo", gModuleName)
         End Try
 
     End Function
@@ -72,7 +72,7 @@ Public Class dDepositTransactions
             InsertUpdateRecord = UpdateDataTable(dt)
 
         Catch exp As Exception
-            Throw VSTLError(exp, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(exp, "InsertUpdateRecord", gModuleName)
         End Try
 
 

@@ -29,7 +29,7 @@ Public Class dDisbursementSchedule
             GetRecord = OpenDataTable(sQry, dt, TableName)
 
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecord", gModuleName)
+            Throw LANVOVEXError(exp, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -58,7 +58,7 @@ Public Class dDisbursementSchedule
             InsertUpdateRecord = UpdateDataTable(dt)
 
         Catch exp As Exception
-            Throw VSTLError(exp, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(exp, "InsertUpdateRecord", gModuleName)
         End Try
 
     End Function
@@ -75,7 +75,7 @@ Public Class dDisbursementSchedule
                   " Order By DisbNo"
             GetList = OpenDataTable(sQuery, TableName)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetList", gModuleName)
+            Throw LANVOVEXError(exp, "GetList", gModuleName)
         End Try
     End Function
 
@@ -92,7 +92,7 @@ Public Class dDisbursementSchedule
             ExecuteQuery(sQuery)
             RemoveContents = True
         Catch exp As Exception
-            Throw VSTLError(exp, "RemoveContents", gModuleName)
+            Throw LANVOVEXError(exp, "RemoveContents", gModuleName)
         End Try
 
     End Function
@@ -110,7 +110,7 @@ Public Class dDisbursementSchedule
             If dt.Rows.Count <> 0 Then getnextDisbNo = CShort(IIf(dt.Rows(0).Item(0).ToString = "", 1, dt.Rows(0).Item(0)))
             dt = Nothing
         Catch exp As Exception
-            Throw VSTLError(exp, "getnextDisbNo", gModuleName)
+            Throw LANVOVEXError(exp, "getnextDisbNo", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -131,7 +131,7 @@ Public Class dDisbursementSchedule
             End If
             GetRecordsForLoanDisbAllotment = OpenDataTable(sQuery, dt, TableName)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecordsForLoanDisbAllotment", gModuleName)
+            Throw LANVOVEXError(exp, "GetRecordsForLoanDisbAllotment", gModuleName)
         End Try
     End Function
 
@@ -157,7 +157,7 @@ Public Class dDisbursementSchedule
             End If
             GetRecordsForUsedAmtUpdation = OpenDataTable(sQuery, dt, TableName)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecordsForUsedAmtUpdation", gModuleName)
+            Throw LANVOVEXError(exp, "GetRecordsForUsedAmtUpdation", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -170,7 +170,7 @@ Public Class dDisbursementSchedule
                      " And (UsedAmount Is Null Or UsedAmount=0) And ActualAmount>0 Order By DisbNo Desc"
             GetRecForDisbReversalEffects = OpenDataTable(sQuery, dt, TableName)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecForDisbReversalEffects", gModuleName)
+            Throw LANVOVEXError(exp, "GetRecForDisbReversalEffects", gModuleName)
         End Try
     End Function
 
@@ -185,7 +185,7 @@ Public Class dDisbursementSchedule
             sQuery = "update DisbursementSchedule set Supervisor=" & pSpr & " where acno = " & pAcno
             MarkDisbAuthorised = ExecuteQuery(sQuery)
         Catch exp As Exception
-            Throw VSTLError(exp, "MarkDisbAuthorised", gModuleName)
+            Throw LANVOVEXError(exp, "MarkDisbAuthorised", gModuleName)
         End Try
     End Function
 
@@ -208,7 +208,7 @@ Public Class dDisbursementSchedule
             & ", ServiceTaxInfo='" & Replace(pServiceTaxInfo, "'", "''") & "' where acno = " & pAcNo & " and DisbNo=1"
             UpdateDisbOptionAndTrfAcNo = ExecuteQuery(sQuery)
         Catch exp As Exception
-            Throw VSTLError(exp, "UpdateDisbOptionAndTrfAcNo", gModuleName)
+            Throw LANVOVEXError(exp, "UpdateDisbOptionAndTrfAcNo", gModuleName)
         End Try
     End Function
 
@@ -249,7 +249,7 @@ Public Class dDisbursementSchedule
                 ServiceTaxInfo = ""
             End If
         Catch exp As Exception
-            Throw VSTLError(exp, "GetDisbOptionAndTrfAcNo", gModuleName)
+            Throw LANVOVEXError(exp, "GetDisbOptionAndTrfAcNo", gModuleName)
         End Try
 
     End Function

@@ -26,7 +26,7 @@ Public Class dDocumentDetails
             GetRecord = OpenDataTable(sQry, dt, TableName)
 
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecord", gModuleName)
+            Throw LANVOVEXError(exp, "GetRecord", gModuleName)
         End Try
 
     End Function
@@ -40,7 +40,7 @@ Public Class dDocumentDetails
             InsertUpdateRecord = UpdateDataTable(dt)
 
         Catch exp As Exception
-            Throw VSTLError(exp, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(exp, "InsertUpdateRecord", gModuleName)
         End Try
 
     End Function

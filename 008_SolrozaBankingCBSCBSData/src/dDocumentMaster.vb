@@ -22,7 +22,7 @@ Public Class dDocumentMaster : Inherits DataCommon
             dtTable = OpenDataTable(strSQL, dt, TableName)
             GetRecord = dtTable
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef dt As DataTable) As Boolean
@@ -41,7 +41,7 @@ Public Class dDocumentMaster : Inherits DataCommon
             Next
             InsertUpdateRecord = UpdateDataTable(dt)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     Public Function GetDocumentList() As DataTable
@@ -62,7 +62,7 @@ Public Class dDocumentMaster : Inherits DataCommon
                 GetDescription = objTemp
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDescription", gModuleName)
+            Throw LANVOVEXError(ex, "GetDescription", gModuleName)
         End Try
     End Function
     Public Function GetRecordCustBankDocu(ByVal AutoNo As Integer, ByVal pCustBankDoc As Integer) As DataTable
@@ -77,7 +77,7 @@ Public Class dDocumentMaster : Inherits DataCommon
             dtTable = OpenDataTable(strSQL)
             GetRecordCustBankDocu = dtTable
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordCustBankDocu", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordCustBankDocu", gModuleName)
         End Try
     End Function
 End Class

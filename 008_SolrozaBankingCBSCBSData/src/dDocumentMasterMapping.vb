@@ -25,7 +25,7 @@ Public Class dDocumentMasterMapping : Inherits DataCommon
             ' table.
             dtTable = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function GetRecordBySecurityNature(ByVal intSecurityCd As Short, Optional ByRef sQuery As String = "", Optional ByVal dt As DataTable = Nothing) As DataTable
@@ -40,7 +40,7 @@ Public Class dDocumentMasterMapping : Inherits DataCommon
             End If
             GetRecordBySecurityNature = OpenDataTable(strSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordBySecurityNature", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordBySecurityNature", gModuleName)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef dt As DataTable) As Boolean
@@ -59,7 +59,7 @@ Public Class dDocumentMasterMapping : Inherits DataCommon
             Next
             InsertUpdateRecord = UpdateDataTable(dt)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     Public Function GetRecordBySecNatBanCustDocu(ByVal intSecurityCd As Short, ByVal pCustBankDoc As Integer) As DataTable
@@ -127,7 +127,7 @@ Public Class dDocumentMasterMapping : Inherits DataCommon
             GetRecordBySecNatBanCustDocu = dtTable
             dtTable = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordBySecNatBanCustDocu", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordBySecNatBanCustDocu", gModuleName)
         End Try
 
     End Function

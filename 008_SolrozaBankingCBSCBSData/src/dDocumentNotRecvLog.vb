@@ -28,7 +28,7 @@ Public Class dDocumentNotRecvLog
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
 
     End Function
@@ -57,7 +57,7 @@ Public Class dDocumentNotRecvLog
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -79,7 +79,7 @@ Public Class dDocumentNotRecvLog
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetRecordByAcno_Limit", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByAcno_Limit", gModuleName, True)
         End Try
 
     End Function
@@ -94,7 +94,7 @@ Public Class dDocumentNotRecvLog
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "DeleteRecordsForAccount", gModuleName, True)
+            Throw LANVOVEXError(ex, "DeleteRecordsForAccount", gModuleName, True)
         End Try
     End Function
 End Class

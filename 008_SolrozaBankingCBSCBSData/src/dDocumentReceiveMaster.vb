@@ -30,7 +30,7 @@ Public Class dDocumentReceiveMaster
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
 
     End Function
@@ -62,7 +62,7 @@ Public Class dDocumentReceiveMaster
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -84,7 +84,7 @@ Public Class dDocumentReceiveMaster
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetRecordByAcno_Limit", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByAcno_Limit", gModuleName, True)
         End Try
 
     End Function
@@ -99,7 +99,7 @@ Public Class dDocumentReceiveMaster
             GetListByAcno = OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetRecordByAcno_Limit", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByAcno_Limit", gModuleName, True)
         End Try
     End Function
 
@@ -113,7 +113,7 @@ Public Class dDocumentReceiveMaster
             GetSecurityID_SecNature = OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetSecurityID_SecNature", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetSecurityID_SecNature", gModuleName, True)
         End Try
 
     End Function
@@ -135,7 +135,7 @@ Public Class dDocumentReceiveMaster
             GetSecurityNature = OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetSecurityNature", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetSecurityNature", gModuleName, True)
         End Try
 
     End Function
@@ -146,7 +146,7 @@ Public Class dDocumentReceiveMaster
             sQuery = " select c.code,c.Name from SecurityMaster s,Customer c   where securityId = " & pSecurityID & " and s.CustomerNo = c.Code "
             GetSecIDCustName = OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSecIDCustName", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetSecIDCustName", gModuleName, True)
         End Try
     End Function
     Public Function GetSecurityIDSecNat(ByVal pSecurityID As Integer, ByVal pSecNatu As Integer) As DataTable
@@ -167,7 +167,7 @@ Public Class dDocumentReceiveMaster
             GetSecurityIDSecNat = dtTemp1
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetSecurityNature", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetSecurityNature", gModuleName, True)
         End Try
     End Function
     Public Function DeleteRecords(ByVal pSecuId As Int16) As Boolean
@@ -182,7 +182,7 @@ Public Class dDocumentReceiveMaster
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "DeleteRecords", gModuleName, True)
+            Throw LANVOVEXError(ex, "DeleteRecords", gModuleName, True)
         End Try
 
     End Function
@@ -231,7 +231,7 @@ Public Class dDocumentReceiveMaster
             GetSecurityIDSecNatByBakCustDoc = OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetSecurityIDSecNatByBakCustDoc", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetSecurityIDSecNatByBakCustDoc", gModuleName, True)
         End Try
     End Function
 
@@ -248,7 +248,7 @@ Public Class dDocumentReceiveMaster
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "DeleteAcnoRecords", gModuleName, True)
+            Throw LANVOVEXError(ex, "DeleteAcnoRecords", gModuleName, True)
         End Try
 
     End Function
@@ -265,7 +265,7 @@ Public Class dDocumentReceiveMaster
             GetPendingDocumentDetails = OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetPendingDocumentDetails", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetPendingDocumentDetails", gModuleName, True)
         End Try
     End Function
 End Class

@@ -56,7 +56,7 @@ Public Class dDraftLost : Inherits DataCommon
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         Finally
             ' Disposes only the batch lookup table; the returned tables come from separate
             ' OpenDataTable calls.
@@ -74,7 +74,7 @@ Public Class dDraftLost : Inherits DataCommon
         Try
             Return UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -134,7 +134,7 @@ Public Class dDraftLost : Inherits DataCommon
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordOnInstNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordOnInstNo", gModuleName, True)
         End Try
 
     End Function
@@ -156,7 +156,7 @@ Public Class dDraftLost : Inherits DataCommon
             End If
             Return OpenDataTable(ssql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordOnBatch", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordOnBatch", gModuleName, True)
         End Try
 
     End Function
@@ -173,7 +173,7 @@ Public Class dDraftLost : Inherits DataCommon
 
             Return (OpenDataTable(sSQL, TableName, True))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByName", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListByName", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -193,7 +193,7 @@ Public Class dDraftLost : Inherits DataCommon
             rowIns = ExecuteQuery(ssql, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateCashierAuto", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateCashierAuto", gModuleName, True)
         End Try
     End Function
 

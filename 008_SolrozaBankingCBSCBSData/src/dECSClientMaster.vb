@@ -24,7 +24,7 @@ Public Class dECSClientMaster : Inherits DataCommon
             Return OpenDataTable(sSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
 
     End Function
@@ -33,7 +33,7 @@ Public Class dECSClientMaster : Inherits DataCommon
         Try
             Return UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -49,7 +49,7 @@ Public Class dECSClientMaster : Inherits DataCommon
             Return Val(ds.Rows(0).Item("Auto"))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAutoNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAutoNo", gModuleName, True)
         Finally
             ds = Nothing
         End Try
@@ -64,7 +64,7 @@ Public Class dECSClientMaster : Inherits DataCommon
             Return OpenDataTable(sSql, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 
@@ -75,7 +75,7 @@ Public Class dECSClientMaster : Inherits DataCommon
             Return OpenDataTable(sSql, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRefAutoList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRefAutoList", gModuleName, True)
         End Try
     End Function
 

@@ -227,7 +227,7 @@ Partial Public Class dExceptionalProcedure
             ExecuteQuery(SQL.Replace(vbCrLf, ""), True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "CreateSigPhotoNotRecvStoredProc", "DataCommon", True)
+            Throw LANVOVEXError(ex, "CreateSigPhotoNotRecvStoredProc", "DataCommon", True)
         Finally
             blnUseSignServer = 0
         End Try

@@ -10,7 +10,7 @@ Public Class dFDIntPaySchedule
             Dim sSql As String = "Select " & dbHelper.GetFieldNames("FDIntPaySchedule") & " from FDIntPaySchedule where 1=2"
             Return OpenDataTable(sSql, "FDIntPaySchedule")
         Catch ex As Exception
-            Throw VSTLError(ex, "GetEmptyDataTable", gModuleName)
+            Throw LANVOVEXError(ex, "GetEmptyDataTable", gModuleName)
         End Try
     End Function
 
@@ -18,7 +18,7 @@ Public Class dFDIntPaySchedule
         Try
             InsertUpdateRecord = UpdateDataTable(rs)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 

@@ -28,7 +28,7 @@ Public Class dFDODActivationTable
             End If
             GetRecord = OpenDataTable(strSql, dt, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -50,7 +50,7 @@ Public Class dFDODActivationTable
             Next
             InsertUpdateRecord = UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -64,7 +64,7 @@ Public Class dFDODActivationTable
             If dt.Rows.Count = 0 Then Return 1
             Return IIf(IsDBNull(dt.Rows(0).Item(0)) = True, 1, dt.Rows(0).Item(0))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextSerialNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNextSerialNo", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -78,7 +78,7 @@ Public Class dFDODActivationTable
             If dt.Rows.Count = 0 Then Return 1
             Return IIf(IsDBNull(dt.Rows(0).Item(0)) = True, 1, dt.Rows(0).Item(0))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextBatchId", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNextBatchId", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -90,7 +90,7 @@ Public Class dFDODActivationTable
             If dt.Rows.Count = 0 Then Return 1
             Return IIf(IsDBNull(dt.Rows(0).Item(0)) = True, 1, dt.Rows(0).Item(0))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextBatchNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNextBatchNo", gModuleName, True)
         End Try
     End Function
 
@@ -138,7 +138,7 @@ Public Class dFDODActivationTable
             Return dtObject
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextBatchNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNextBatchNo", gModuleName, True)
         End Try
     End Function
 
@@ -158,7 +158,7 @@ Public Class dFDODActivationTable
                      "  order by serialno"
             GetListByBatchIdForAuthorisation = OpenDataTable(strSql, dt, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByBatchIdForAuthorisation", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListByBatchIdForAuthorisation", gModuleName, True)
         End Try
     End Function
 
@@ -183,7 +183,7 @@ Public Class dFDODActivationTable
 
             GetListActivate = OpenDataTable(strSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListActivate", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListActivate", gModuleName, True)
         End Try
     End Function
     Public Function GetFDODActive(ByVal lgAcno As Double, _
@@ -199,7 +199,7 @@ Public Class dFDODActivationTable
 
             GetFDODActive = OpenDataTable(strSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListActivate", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListActivate", gModuleName, True)
         End Try
     End Function
     Public Function GetListByCustNo(ByVal lgCustNo As Integer, _
@@ -331,7 +331,7 @@ Public Class dFDODActivationTable
             strSql = strSql & " order by d.acno,d.depositnumber"
             GetListByCustNo = OpenDataTable(strSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByCustNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListByCustNo", gModuleName, True)
         End Try
     End Function
 
@@ -347,7 +347,7 @@ Public Class dFDODActivationTable
 
             GetRecordByDepositAccount = OpenDataTable(strSql, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByDepositAccount", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByDepositAccount", gModuleName, True)
         End Try
     End Function
 
@@ -365,7 +365,7 @@ Public Class dFDODActivationTable
 
             GetRecordForAuthorisation = OpenDataTable(strSql, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -380,7 +380,7 @@ Public Class dFDODActivationTable
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkStatusAsClosed", gModuleName, True)
+            Throw LANVOVEXError(ex, "MarkStatusAsClosed", gModuleName, True)
         End Try
     End Function
 
@@ -407,7 +407,7 @@ Public Class dFDODActivationTable
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLimitAcNoAndLimitNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetLimitAcNoAndLimitNo", gModuleName, True)
         Finally
             ' The table is cleared and disposed on every path, including after an exception.
             If Not mDT Is Nothing Then
@@ -435,7 +435,7 @@ Public Class dFDODActivationTable
                        GetDateStringForSQL(mWorkingDate, False) & "'"
             GetFDODQuery = OpenDataTable(strSql, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFDODQuery", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetFDODQuery", gModuleName, True)
         End Try
     End Function
 
@@ -474,7 +474,7 @@ Public Class dFDODActivationTable
             ratemasternew(pAcNo, mEffectDate, mLimitNo)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFDODQuery", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetFDODQuery", gModuleName, True)
         End Try
     End Function
 

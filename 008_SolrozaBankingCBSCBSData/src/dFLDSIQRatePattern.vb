@@ -34,7 +34,7 @@ Public Class dFLDSIQRatePattern
             GetRecord = OpenDataTable(sSql, dt, TableName)
 
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecord", gModuleName)
+            Throw LANVOVEXError(exp, "GetRecord", gModuleName)
         End Try
 
     End Function
@@ -57,7 +57,7 @@ Public Class dFLDSIQRatePattern
             End If
             InsertUpdateRecord = UpdateDataTable(dt)
         Catch exp As Exception
-            Throw VSTLError(exp, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(exp, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -74,7 +74,7 @@ Public Class dFLDSIQRatePattern
             GetRecordByDateCondition = OpenDataTable(sSql, dt, TableName)
 
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecordByDateCondition", gModuleName)
+            Throw LANVOVEXError(exp, "GetRecordByDateCondition", gModuleName)
         End Try
     End Function
 
@@ -108,7 +108,7 @@ Public Class dFLDSIQRatePattern
             End If
             Return OpenDataTable(sSql, TableName)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetList", gModuleName)
+            Throw LANVOVEXError(exp, "GetList", gModuleName)
         End Try
     End Function
 
@@ -136,7 +136,7 @@ Public Class dFLDSIQRatePattern
             End If
             Return OpenDataTable(sSql, TableName)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetList", gModuleName)
+            Throw LANVOVEXError(exp, "GetList", gModuleName)
         End Try
     End Function
 
@@ -175,7 +175,7 @@ Public Class dFLDSIQRatePattern
 
             GetListForAuthorisation = OpenDataTable(sSql, TableName)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetListForAuthorisation", gModuleName)
+            Throw LANVOVEXError(exp, "GetListForAuthorisation", gModuleName)
         End Try
     End Function
     Public Function GetValidPatternList(ByVal vrWorkingDate As Date, _
@@ -188,7 +188,7 @@ Public Class dFLDSIQRatePattern
             Return OpenDataTable(sSql, TableName)
         Catch exp As Exception
 
-            Throw VSTLError(exp, "GetValidPatternList", gModuleName)
+            Throw LANVOVEXError(exp, "GetValidPatternList", gModuleName)
         End Try
     End Function
 
@@ -213,7 +213,7 @@ Public Class dFLDSIQRatePattern
 
 
         Catch exp As Exception
-            Throw VSTLError(exp, "IsValidFLDSIQType", gModuleName)
+            Throw LANVOVEXError(exp, "IsValidFLDSIQType", gModuleName)
         End Try
     End Function
 
@@ -236,7 +236,7 @@ Public Class dFLDSIQRatePattern
             End Select
             GetDescForPatternNo = sCriteria
         Catch exp As Exception
-            Throw VSTLError(exp, "GetDescForPatternNo", gModuleName)
+            Throw LANVOVEXError(exp, "GetDescForPatternNo", gModuleName)
         End Try
 
     End Function
@@ -256,7 +256,7 @@ Public Class dFLDSIQRatePattern
             GetAllRecordForPatternNo = OpenDataTable(ssql, TableName)
 
         Catch exp As Exception
-            Throw VSTLError(exp, "GetAllRecordForPatternNo", gModuleName)
+            Throw LANVOVEXError(exp, "GetAllRecordForPatternNo", gModuleName)
         End Try
     End Function
     Private Function GetNextFLDSIQTypeNo() As Integer
@@ -274,7 +274,7 @@ Public Class dFLDSIQRatePattern
 
 
         Catch exp As Exception
-            Throw VSTLError(exp, "GetNextFLDSIQTypeNo", gModuleName)
+            Throw LANVOVEXError(exp, "GetNextFLDSIQTypeNo", gModuleName)
         End Try
     End Function
 
@@ -297,7 +297,7 @@ Public Class dFLDSIQRatePattern
             End If
 
         Catch exp As Exception
-            Throw VSTLError(exp, "CheckDuplicate", gModuleName)
+            Throw LANVOVEXError(exp, "CheckDuplicate", gModuleName)
         End Try
 
     End Function

@@ -25,7 +25,7 @@ Public Class dFixedMaturityPara
             rs = OpenDataTable(strQuery, rs, "", True)
             GetAccountTypeCodeDescr = rs
         Catch exp As Exception
-            Throw VSTLError(exp, "GetAccountTypeCodeDescr", gModuleName, True)
+            Throw LANVOVEXError(exp, "GetAccountTypeCodeDescr", gModuleName, True)
         End Try
     End Function
 
@@ -44,7 +44,7 @@ Public Class dFixedMaturityPara
                 GetAccountTypeName = ""
             End If
         Catch exp As Exception
-            Throw VSTLError(exp, "GetAccountTypeName", gModuleName, True)
+            Throw LANVOVEXError(exp, "GetAccountTypeName", gModuleName, True)
         Finally
             rs = Nothing
         End Try
@@ -59,7 +59,7 @@ Public Class dFixedMaturityPara
             " where AcType =" & AcType & " and Upper(CurrencyCode) = '" & CurrenyCode.ToString.ToUpper.Replace("'", "''") & "' "
             GetRecord = OpenDataTable(strQuery, TableName, True)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(exp, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -67,7 +67,7 @@ Public Class dFixedMaturityPara
         Try
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch exp As Exception
-            Throw VSTLError(exp, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(exp, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -85,7 +85,7 @@ Public Class dFixedMaturityPara
                 GetTermDepoSchme = ""
             End If
         Catch exp As Exception
-            Throw VSTLError(exp, "GetTermDepoSchme", gModuleName, True)
+            Throw LANVOVEXError(exp, "GetTermDepoSchme", gModuleName, True)
         Finally
             rs = Nothing
         End Try

@@ -20,7 +20,7 @@ Public Class dFlexiActivate
             End If
             GetRecord = OpenDataTable(sSql, dt, TableName)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecord", gModuleName)
+            Throw LANVOVEXError(exp, "GetRecord", gModuleName)
         End Try
 
     End Function
@@ -29,7 +29,7 @@ Public Class dFlexiActivate
         Try
             InsertUpdateRecord = UpdateDataTable(dt)
         Catch exp As Exception
-            Throw VSTLError(exp, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(exp, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -77,7 +77,7 @@ Public Class dFlexiActivate
             Return oDT
         Catch exp As Exception
 
-            Throw VSTLError(exp, "GetUnAuthorisedList", gModuleName)
+            Throw LANVOVEXError(exp, "GetUnAuthorisedList", gModuleName)
         Finally
             ' This only clears the local reference. The table already returned to the caller is
             ' unaffected.
@@ -94,7 +94,7 @@ Public Class dFlexiActivate
             oDT = OpenDataTable(sSelectString, TableName)
             Return oDT
         Catch exp As Exception
-            Throw VSTLError(exp, "GetFDListForCustId", gModuleName)
+            Throw LANVOVEXError(exp, "GetFDListForCustId", gModuleName)
         Finally
             oDT = Nothing
         End Try

@@ -52,7 +52,7 @@ Public Class dForexIFace
             End If
             Return Me.OpenDataTable(Query, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -81,7 +81,7 @@ Public Class dForexIFace
                                 "where a.basetype=1 and a.authorised=0 and a.acno=" & pAcno & " and g.branchcode=" & pBranchCode
             Return Me.OpenDataTable(Query, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetGLAccountDetails", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetGLAccountDetails", gModuleName, True)
         End Try
     End Function
 

@@ -23,7 +23,7 @@ Public Class dForwardBooking
             End If
             Return Me.OpenDataTable(Query, dt, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef dt As DataTable) As Boolean
@@ -45,7 +45,7 @@ Public Class dForwardBooking
             End If
             InsertUpdateRecord = Me.UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         Finally
             Row = Nothing
             cm = Nothing
@@ -69,7 +69,7 @@ Public Class dForwardBooking
             End If
             dt = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextClgAuto", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNextClgAuto", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -85,7 +85,7 @@ Public Class dForwardBooking
                             GetIsNullForSQL() & "(mergestatus,0)=0 order by auto"
             Return Me.OpenDataTable(Query, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToMergeIntoBookingClg", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListToMergeIntoBookingClg", gModuleName, True)
         End Try
     End Function
 End Class

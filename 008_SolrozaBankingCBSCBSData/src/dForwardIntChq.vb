@@ -22,7 +22,7 @@ Public Class dForwardIntChq
             End If
             Return Me.OpenDataTable(Query, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -31,7 +31,7 @@ Public Class dForwardIntChq
         Try
             Return Me.UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -54,14 +54,14 @@ Public Class dForwardIntChq
             GetListForAcNoDate = dt
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAcNoDate", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForAcNoDate", gModuleName, True)
         End Try
     End Function
     Public Function GetNextAutoForFwdIntChq() As Integer
         Try
             GetNextAutoForFwdIntChq = Me.GetNextAutoNo("forwardintchq")
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAcNoDate", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForAcNoDate", gModuleName, True)
         End Try
     End Function
 
@@ -79,7 +79,7 @@ Public Class dForwardIntChq
 
             GetUnAuthorisedList = Me.OpenDataTable(Query, dt, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAcNoDate", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForAcNoDate", gModuleName, True)
         End Try
     End Function
 
@@ -102,7 +102,7 @@ Public Class dForwardIntChq
                         "' group by a.acno, a.depositNo,b.alphacode "
             GetUnAuthorisedList1 = Me.OpenDataTable(Query, dt, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAcNoDate", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForAcNoDate", gModuleName, True)
         End Try
     End Function
 
@@ -122,7 +122,7 @@ Public Class dForwardIntChq
 
             GetUnAuthoListForAcNoDepNo = Me.OpenDataTable(Query, dt, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthoListForAcNoDepNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUnAuthoListForAcNoDepNo", gModuleName, True)
         End Try
     End Function
 
@@ -147,7 +147,7 @@ Public Class dForwardIntChq
             Me.ExecuteQuery(sbQuery.ToString(), True, 180)
             PassInBulk = True
         Catch ex As Exception
-            Throw VSTLError(ex, "PassInBulk", gModuleName, True)
+            Throw LANVOVEXError(ex, "PassInBulk", gModuleName, True)
         End Try
     End Function
 
@@ -172,7 +172,7 @@ Public Class dForwardIntChq
             Me.ExecuteQuery(sbQuery.ToString(), True, 180)
             PassInIndividual = True
         Catch ex As Exception
-            Throw VSTLError(ex, "PassInIndividual", gModuleName, True)
+            Throw LANVOVEXError(ex, "PassInIndividual", gModuleName, True)
         End Try
     End Function
     Public Function GetUnPrintedListForFwdChq(ByVal pAcType As Int16, ByVal pFromBr As Int32, ByVal pToBr As Int32, ByVal pFromAcNo As Int64, ByVal pToAcNo As Int64) As DataTable
@@ -191,7 +191,7 @@ Public Class dForwardIntChq
             pdt = Me.OpenDataTable(Query, pdt, TableName, True)
             GetUnPrintedListForFwdChq = pdt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnPrintedListForFwdChq", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUnPrintedListForFwdChq", gModuleName, True)
         End Try
     End Function
     Public Function MarakAsPrintedCheque(ByVal pAcType As Int16, ByVal pFromBr As Int32, ByVal pToBr As Int32, ByVal pFromAcNo As Double, ByVal pToAcNo As Double, _
@@ -259,7 +259,7 @@ Public Class dForwardIntChq
             Me.ExecuteQuery(Query, True, 180)
             MarakAsPrintedCheque = True
         Catch ex As Exception
-            Throw VSTLError(ex, "MarakAsPrintedCheque", gModuleName, True)
+            Throw LANVOVEXError(ex, "MarakAsPrintedCheque", gModuleName, True)
         End Try
     End Function
 

@@ -156,9 +156,9 @@ Partial Public Class dFriTrans
             ' changes between calls.
             OccContra = OpenDataTable(sql, TableName, True)
         Catch ex As Exception
-            ' A failure is rethrown through VSTLError with the method name, so no partial table is
+            ' A failure is rethrown through LANVOVEXError with the method name, so no partial table is
             ' returned.
-            Throw VSTLError(ex, "OccContra", gModuleName, True)
+            Throw LANVOVEXError(ex, "OccContra", gModuleName, True)
         End Try
     End Function
 
@@ -239,7 +239,7 @@ Partial Public Class dFriTrans
             ' Both methods return a table named by TableName, whatever the source table.
             ObcContra = OpenDataTable(sql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "ObcContra", gModuleName, True)
+            Throw LANVOVEXError(ex, "ObcContra", gModuleName, True)
         End Try
     End Function
 

@@ -99,7 +99,7 @@ Partial Public Class dFriTrans
 
             Return OpenDataTable(strSelect, TableName, True)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "IccContra", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "IccContra", gModuleName, True)
         End Try
     End Function
 
@@ -152,7 +152,7 @@ Partial Public Class dFriTrans
 
             Return OpenDataTable(strSelect, TableName, True)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "IbcContra", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "IbcContra", gModuleName, True)
         End Try
     End Function
 
@@ -189,7 +189,7 @@ Partial Public Class dFriTrans
 
             Return OpenDataTable(strSelect, TableName, True)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "SaviFixFD2SBReversal", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "SaviFixFD2SBReversal", gModuleName, True)
         End Try
     End Function
 
@@ -202,7 +202,7 @@ Partial Public Class dFriTrans
                         "order by acno, depositnumber desc "
             Return OpenDataTable(strSelect, TableName, True)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "SaviFixFD2SBDeposits", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "SaviFixFD2SBDeposits", gModuleName, True)
         End Try
     End Function
 
@@ -244,7 +244,7 @@ Partial Public Class dFriTrans
 
             Return OpenDataTable(sqlStr, TableName, True)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetLoanOverDueTable", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetLoanOverDueTable", gModuleName, True)
         End Try
     End Function
 
@@ -260,7 +260,7 @@ Partial Public Class dFriTrans
                         "order by glaccountnumber "
             Return OpenDataTable(strSelect, TableName, True)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "LoanOverDueBalanceTransfer", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "LoanOverDueBalanceTransfer", gModuleName, True)
         End Try
     End Function
 
@@ -268,7 +268,7 @@ Partial Public Class dFriTrans
         Try
             Return Me.UpdateDataTable(dt)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "UpdateRecordSet", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "UpdateRecordSet", gModuleName, True)
         End Try
     End Function
 
@@ -310,7 +310,7 @@ Partial Public Class dFriTrans
 
             Return OpenDataTable(strSelect, TableName, True)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "ArbitrationContra", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "ArbitrationContra", gModuleName, True)
         End Try
     End Function
 
@@ -350,7 +350,7 @@ Partial Public Class dFriTrans
             End If
             Return OpenDataTable(strSelect, TableName, True)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetInterBranchTransactionRecords", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetInterBranchTransactionRecords", gModuleName, True)
         End Try
     End Function
 
@@ -380,7 +380,7 @@ Partial Public Class dFriTrans
                 GetHOBranchCode = 0
             End If
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetHOBranchCode", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetHOBranchCode", gModuleName, True)
         End Try
     End Function
 
@@ -409,7 +409,7 @@ Partial Public Class dFriTrans
                 GetHOGLAccountForBranches = 0
             End If
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetHOGLAccountForBranches", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetHOGLAccountForBranches", gModuleName, True)
         End Try
     End Function
 
@@ -425,7 +425,7 @@ Partial Public Class dFriTrans
             ExecuteCommand(cmdOraDayBegin, False)
             Return True
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "DayEndDateCheckProcess", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "DayEndDateCheckProcess", gModuleName, True)
         End Try
     End Function
 
@@ -459,7 +459,7 @@ Partial Public Class dFriTrans
 
             Return OpenDataTable(strSelect, TableName, True)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetBondPayment", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetBondPayment", gModuleName, True)
         End Try
     End Function
 
@@ -491,7 +491,7 @@ Partial Public Class dFriTrans
             End If
             Return OpenDataTable(strSelect, TableName, True)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetBondIssueAmount", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetBondIssueAmount", gModuleName, True)
         End Try
     End Function
 
@@ -521,7 +521,7 @@ Partial Public Class dFriTrans
 
             Return OpenDataTable(strSelect, TableName, True)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetBondIntPaidAmount", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetBondIntPaidAmount", gModuleName, True)
         End Try
     End Function
     Public Function GetDayEndSweepmanagementAccounts(Optional ByVal lngAuto As Long = 0) As DataTable
@@ -541,7 +541,7 @@ Partial Public Class dFriTrans
             strsql.Append(" order by d.branchcode,d.fromacno")
             Return OpenDataTable(strsql.ToString, TableName, True)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetDayEndSweepmanagementAccounts", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetDayEndSweepmanagementAccounts", gModuleName, True)
         Finally
             strsql = Nothing
         End Try
@@ -582,7 +582,7 @@ Partial Public Class dFriTrans
 
             Return OpenDataTable(strSelect, TableName, True)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "RentReceivedContra", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "RentReceivedContra", gModuleName, True)
         End Try
     End Function
 

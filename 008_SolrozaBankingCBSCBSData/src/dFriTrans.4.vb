@@ -42,7 +42,7 @@ Partial Public Class dFriTrans
             Return OpenDataTable(sSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRentReceived", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRentReceived", gModuleName, True)
 
         End Try
     End Function
@@ -75,7 +75,7 @@ Partial Public Class dFriTrans
                 "(select acno from accounts where status <> 9 and actype = 1)"
             Return OpenDataTable(sSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDataForInterBranchHOTrans", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetDataForInterBranchHOTrans", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -123,7 +123,7 @@ Partial Public Class dFriTrans
             Return OpenDataTable(sSQl, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBalanceForInterBranchVoucher", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetBalanceForInterBranchVoucher", gModuleName, True)
 
         End Try
     End Function
@@ -147,7 +147,7 @@ Partial Public Class dFriTrans
             Return OpenDataTable(sSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetHOBranchAcccountList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetHOBranchAcccountList", gModuleName, True)
 
         End Try
     End Function
@@ -170,7 +170,7 @@ Partial Public Class dFriTrans
             Return OpenDataTable(sSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetHOAccount", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetHOAccount", gModuleName, True)
 
         End Try
     End Function
@@ -380,7 +380,7 @@ Partial Public Class dFriTrans
                 SaveErrorLog("UR5 No of Records >> " & dtMain.Rows.Count.ToString)
 
             Catch ex As Exception
-                Throw VSTLError(ex, "GetUnrealizedForexBalance", gModuleName, True)
+                Throw LANVOVEXError(ex, "GetUnrealizedForexBalance", gModuleName, True)
             End Try
         Finally
             sSQL = ""

@@ -83,7 +83,7 @@ Partial Public Class dFriTrans
             dt.Rows.Add(dr)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "AddRow", gModuleName, True)
+            Throw LANVOVEXError(ex, "AddRow", gModuleName, True)
         Finally
             dr = Nothing
         End Try
@@ -281,7 +281,7 @@ SelectBoxBalance:
 
         Catch ex As Exception
             SaveErrorLog1("Error >> " & ex.Message.ToString)
-            Throw VSTLError(ex, "GetRealisedGainLoss", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRealisedGainLoss", gModuleName, True)
         Finally
 
             dtCurrencyPurchase = Nothing
@@ -307,7 +307,7 @@ SelectBoxBalance:
             dt.Rows.Add(dr)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "AddPurSalesRow", gModuleName, True)
+            Throw LANVOVEXError(ex, "AddPurSalesRow", gModuleName, True)
         End Try
     End Sub
 
@@ -336,7 +336,7 @@ SelectBoxBalance:
 
             returnTable = OpenDataTable(pQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetrealizedForexBalance", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetrealizedForexBalance", gModuleName, True)
         Finally
             pQuery = ""
         End Try
@@ -347,7 +347,7 @@ SelectBoxBalance:
         Try
             Call ExecuteQuery(pQuery, True, 180)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateSalesPurchaseVouchFlag", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateSalesPurchaseVouchFlag", gModuleName, True)
         End Try
     End Sub
 
@@ -369,7 +369,7 @@ SelectBoxBalance:
 
             returnTable = OpenDataTable(pQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordsForUnclaimedAccounts", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordsForUnclaimedAccounts", gModuleName, True)
         Finally
             pQuery = ""
         End Try
@@ -402,7 +402,7 @@ SelectBoxBalance:
             returnTable = OpenDataTable(pQuery, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordsForProvisonOfBadDebts", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordsForProvisonOfBadDebts", gModuleName, True)
         Finally
             pQuery = ""
         End Try
@@ -448,7 +448,7 @@ SelectBoxBalance:
                 dtRegionDateMst = OpenDataTable(pQuery, "", True)
 
                 ' Rows(0) assumes the previous start date exists in RegionDateMst. A missing
-                ' row throws and is rethrown through VSTLError. A non-numeric RegionDay is
+                ' row throws and is rethrown through LANVOVEXError. A non-numeric RegionDay is
                 ' treated as 0 and fails the check.
                 If IIf(Not IsNumeric(dtRegionDateMst.Rows(0)("RegionDay")), 0, dtRegionDateMst.Rows(0)("RegionDay")) <> 1 Then
                     pErrorMessage = "Previous Date Should be First Day Of Month"
@@ -487,7 +487,7 @@ SelectBoxBalance:
 
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "ValidateGLRevaluationDate", gModuleName, True)
+            Throw LANVOVEXError(ex, "ValidateGLRevaluationDate", gModuleName, True)
         End Try
     End Function
 

@@ -60,7 +60,7 @@ Partial Public Class dFriTrans
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRevaluationDate", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRevaluationDate", gModuleName, True)
         Finally
             If Not lrs Is Nothing Then
                 lrs.Rows.Clear()
@@ -203,7 +203,7 @@ Partial Public Class dFriTrans
                 Return Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GLRevaluation", gModuleName, True)
+            Throw LANVOVEXError(ex, "GLRevaluation", gModuleName, True)
         Finally
             lSql = ""
         End Try
@@ -258,7 +258,7 @@ Partial Public Class dFriTrans
             lSql = lSql + " order by a.currencycode,g.trndate"
             Return OpenDataTable(lSql, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GLRevaluation", gModuleName, True)
+            Throw LANVOVEXError(ex, "GLRevaluation", gModuleName, True)
         Finally
             lSql = ""
         End Try
@@ -290,7 +290,7 @@ Partial Public Class dFriTrans
             End If
             Return OpenDataTable(lSql, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToTransferFXPLBalanceToLocalCurrency", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListToTransferFXPLBalanceToLocalCurrency", gModuleName, True)
         End Try
     End Function
 
@@ -351,7 +351,7 @@ Partial Public Class dFriTrans
                 DropTableExist(TmpTableName, True)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateUnrealizedForexPLBalance", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateUnrealizedForexPLBalance", gModuleName, True)
         Finally
         End Try
     End Sub
@@ -379,7 +379,7 @@ Partial Public Class dFriTrans
             pCurrencyRate = CType(lCmd.Parameters("@PRate").Value, Double)
             Return lRs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFxSalesRate", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetFxSalesRate", gModuleName, True)
         End Try
     End Function
 
@@ -404,7 +404,7 @@ Partial Public Class dFriTrans
             End If
             Return lDa
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDataAdapter", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetDataAdapter", gModuleName, True)
         Finally
             ' Clearing the local here does not affect the caller, because the Return value was
             ' already evaluated.
@@ -424,7 +424,7 @@ Partial Public Class dFriTrans
                                  " And Left(d.AcNo, 4) <> 9999  and d.crdr in (3,6) and d.status = 0 and d.authorised = 1 and d.type < 26 and  isnull(d.fritransindicator,0) < 2  "
             Return OpenDataTable(lSql, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRsForInterbranchTrn", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRsForInterbranchTrn", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -439,7 +439,7 @@ Partial Public Class dFriTrans
             End If
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "ResetRebateAmount", gModuleName, True)
+            Throw LANVOVEXError(ex, "ResetRebateAmount", gModuleName, True)
         End Try
     End Function
 

@@ -42,7 +42,7 @@ Partial Public Class dFriTrans
             Return OpenDataTable(SQry, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "OFFLINEDDTRFTOHO", gModuleName, True)
+            Throw LANVOVEXError(ex, "OFFLINEDDTRFTOHO", gModuleName, True)
 
         End Try
 
@@ -66,7 +66,7 @@ Partial Public Class dFriTrans
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAdviceNumber", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAdviceNumber", gModuleName, True)
         End Try
 
     End Function

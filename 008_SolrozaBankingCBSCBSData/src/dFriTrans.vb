@@ -49,7 +49,7 @@ Partial Public Class dFriTrans
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -125,7 +125,7 @@ Partial Public Class dFriTrans
             Return OpenDataTable(sSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "DdIBTA", gModuleName, True)
+            Throw LANVOVEXError(ex, "DdIBTA", gModuleName, True)
         End Try
     End Function
 
@@ -179,7 +179,7 @@ Partial Public Class dFriTrans
             Return OpenDataTable(sSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "SbCaCcContra", gModuleName, True)
+            Throw LANVOVEXError(ex, "SbCaCcContra", gModuleName, True)
         End Try
     End Function
 
@@ -212,7 +212,7 @@ Partial Public Class dFriTrans
             Return OpenDataTable(sSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "LapsPayOrder", gModuleName, True)
+            Throw LANVOVEXError(ex, "LapsPayOrder", gModuleName, True)
         End Try
     End Function
 
@@ -268,7 +268,7 @@ Partial Public Class dFriTrans
             Return OpenDataTable(sSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "DDMTTT2HO", gModuleName, True)
+            Throw LANVOVEXError(ex, "DDMTTT2HO", gModuleName, True)
         End Try
     End Function
 
@@ -321,7 +321,7 @@ Partial Public Class dFriTrans
             Return OpenDataTable(sSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "AnyAccountTransfer", gModuleName, True)
+            Throw LANVOVEXError(ex, "AnyAccountTransfer", gModuleName, True)
         End Try
     End Function
 
@@ -360,7 +360,7 @@ Partial Public Class dFriTrans
             Return OpenDataTable(sSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FDAccountDr", gModuleName, True)
+            Throw LANVOVEXError(ex, "FDAccountDr", gModuleName, True)
         End Try
     End Function
 
@@ -406,7 +406,7 @@ Partial Public Class dFriTrans
             Return OpenDataTable(sSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "MtTtPayable", gModuleName, True)
+            Throw LANVOVEXError(ex, "MtTtPayable", gModuleName, True)
         End Try
     End Function
 

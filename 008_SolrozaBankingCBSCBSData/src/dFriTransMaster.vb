@@ -28,7 +28,7 @@ Public Class dFriTransMaster
             End If
             Return OpenDataTable(SQry, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -38,12 +38,12 @@ Public Class dFriTransMaster
         Try
             Return UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
     ''' <summary>
-    ''' Returns True even when no row had that Auto. Any failure is rethrown through VSTLError, so
+    ''' Returns True even when no row had that Auto. Any failure is rethrown through LANVOVEXError, so
     ''' the caller gets an exception rather than False.
     ''' </summary>
     Public Function DeleteRecord(ByVal auto_Renamed As Integer) As Boolean
@@ -54,7 +54,7 @@ Public Class dFriTransMaster
             Return True
         Catch ex As Exception
             DeleteRecord = False
-            Throw VSTLError(ex, "DeleteRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "DeleteRecord", gModuleName, True)
         End Try
     End Function
 
@@ -69,7 +69,7 @@ Public Class dFriTransMaster
             rs = OpenDataTable(sQry, TableName, True)
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 
@@ -89,7 +89,7 @@ Public Class dFriTransMaster
             rs = OpenDataTable(sQry, TableName, True)
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
 
     End Function
@@ -102,7 +102,7 @@ Public Class dFriTransMaster
             Dim dAll As New DataCommon
             Return dAll.GetNextAutoNo(TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextAutoNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNextAutoNo", gModuleName, True)
         End Try
     End Function
 
@@ -119,7 +119,7 @@ Public Class dFriTransMaster
             Return OpenDataTable(sSql, "", True)
         Catch ex As Exception
             GetListForIntegrityCheck = Nothing
-            Throw VSTLError(ex, "GetListForIntegrityCheck", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForIntegrityCheck", gModuleName, True)
         End Try
     End Function
 

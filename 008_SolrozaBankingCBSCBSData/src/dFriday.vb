@@ -487,7 +487,7 @@ Public Class dFriday
             End With
             getFdayParameterData = True
         Catch ex As Exception
-            Throw VSTLError(ex, "getFdayParameterData", gModuleName, True)
+            Throw LANVOVEXError(ex, "getFdayParameterData", gModuleName, True)
         Finally
         End Try
 
@@ -566,7 +566,7 @@ Public Class dFriday
             End If
             getFdayParaInsertUpdate = True
         Catch ex As Exception
-            Throw VSTLError(ex, "getFdayParaInsertUpdate", gModuleName, True)
+            Throw LANVOVEXError(ex, "getFdayParaInsertUpdate", gModuleName, True)
         Finally
         End Try
 
@@ -589,7 +589,7 @@ Public Class dFriday
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "getFdayMasterMaxAcNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "getFdayMasterMaxAcNo", gModuleName, True)
         End Try
     End Function
 
@@ -649,7 +649,7 @@ Public Class dFriday
             getFdayMasterList = rsFDMaster
 
         Catch ex As Exception
-            Throw VSTLError(ex, "getFdayMasterList", gModuleName, True)
+            Throw LANVOVEXError(ex, "getFdayMasterList", gModuleName, True)
         End Try
 
     End Function
@@ -673,7 +673,7 @@ Public Class dFriday
             End With
             getFdayMasterCntAcNo = True
         Catch ex As Exception
-            Throw VSTLError(ex, "getFdayMasterCntAcNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "getFdayMasterCntAcNo", gModuleName, True)
         End Try
 
     End Function
@@ -801,7 +801,7 @@ Public Class dFriday
             GetFDayMapingInsertUpdate = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFDayMapingInsertUpdate", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetFDayMapingInsertUpdate", gModuleName, True)
         Finally
 
         End Try
@@ -820,7 +820,7 @@ Public Class dFriday
             GetFDayMapingDelete = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFDayMapingDelete", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetFDayMapingDelete", gModuleName, True)
         Finally
         End Try
 
@@ -871,7 +871,7 @@ Public Class dFriday
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFridayReport", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetFridayReport", gModuleName, True)
         Finally
 
         End Try
@@ -1112,7 +1112,7 @@ Public Class dFriday
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFridayReport", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetFridayReport", gModuleName, True)
         Finally
             rsTemp = Nothing
             rsMstr = Nothing
@@ -1164,7 +1164,7 @@ Public Class dFriday
             blnError = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CountTotalAccounts", gModuleName, True)
+            Throw LANVOVEXError(ex, "CountTotalAccounts", gModuleName, True)
         Finally
         End Try
 
@@ -1209,7 +1209,7 @@ Public Class dFriday
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CreateFridayASCII", gModuleName, True)
+            Throw LANVOVEXError(ex, "CreateFridayASCII", gModuleName, True)
         Finally
 
         End Try
@@ -1504,7 +1504,7 @@ ExitProcess2:
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ProcessFriday1", gModuleName, True)
+            Throw LANVOVEXError(ex, "ProcessFriday1", gModuleName, True)
         Finally
             Select Case DBType
                 Case 2
@@ -1718,7 +1718,7 @@ ExitProcess2:
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ProcessFriday2", gModuleName, True)
+            Throw LANVOVEXError(ex, "ProcessFriday2", gModuleName, True)
         Finally
             Select Case DBType
                 Case 2
@@ -1969,7 +1969,7 @@ ExitProcess2:
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ProcessFriday3", gModuleName, True)
+            Throw LANVOVEXError(ex, "ProcessFriday3", gModuleName, True)
         Finally
             Select Case DBType
                 Case 2
@@ -2250,7 +2250,7 @@ ExitProcess2:
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ProcessFriday4", gModuleName, True)
+            Throw LANVOVEXError(ex, "ProcessFriday4", gModuleName, True)
         Finally
             Select Case DBType
                 Case 2
@@ -2278,7 +2278,7 @@ ExitProcess2:
                 ExecuteQuery(strSQLString, False, 180)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "CreateDummyTableBySQLString", gModuleName, True)
+            Throw LANVOVEXError(ex, "CreateDummyTableBySQLString", gModuleName, True)
         Finally
         End Try
 
@@ -2289,7 +2289,7 @@ ExitProcess2:
         Try
             DropTableExist(strTableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteDummyTable", gModuleName, True)
+            Throw LANVOVEXError(ex, "DeleteDummyTable", gModuleName, True)
         Finally
         End Try
 
@@ -2461,7 +2461,7 @@ ExitProcess2:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "getPrintCashBalances", gModuleName, True)
+            Throw LANVOVEXError(ex, "getPrintCashBalances", gModuleName, True)
         Finally
         End Try
     End Function
@@ -2484,7 +2484,7 @@ ExitProcess2:
             strheading = GetStrings(rsFmaster, "^", "|")
             PrintHeading = strheading
         Catch ex As Exception
-            Throw VSTLError(ex, "PrintHeading", gModuleName, True)
+            Throw LANVOVEXError(ex, "PrintHeading", gModuleName, True)
         Finally
             rsFmaster = Nothing
         End Try

@@ -29,7 +29,7 @@ Public Class dFrozenLimit
 
             Return OpenDataTable(SQry, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
 
     End Function
@@ -52,7 +52,7 @@ Public Class dFrozenLimit
             Next
             Return UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -73,7 +73,7 @@ Public Class dFrozenLimit
 
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAvailableListByAcno_LmtNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAvailableListByAcno_LmtNo", gModuleName, True)
         End Try
     End Function
 
@@ -90,7 +90,7 @@ Public Class dFrozenLimit
                 " and f.operator=u.code and f.acno=a.acno and f.branchcode=" & lgBranchId & " order by f.auto"
             Return OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForCancelEntry", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForCancelEntry", gModuleName, True)
         End Try
     End Function
 
@@ -111,7 +111,7 @@ Public Class dFrozenLimit
 
             dt = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFrozenLimitByAcno_Lmt", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetFrozenLimitByAcno_Lmt", gModuleName, True)
         End Try
     End Function
 
@@ -129,7 +129,7 @@ Public Class dFrozenLimit
                 " And " & GetIsNullForSQL() & "(Status,0)<>9"
             Return OpenDataTable(SQry, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetValidListToCheckForEntry", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetValidListToCheckForEntry", gModuleName, True)
         End Try
     End Function
 #End Region

@@ -29,7 +29,7 @@ Public Class dFundsSweeping
 
             Return OpenDataTable(SQry, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
 
     End Function
@@ -51,7 +51,7 @@ Public Class dFundsSweeping
             Next
             Return UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -67,7 +67,7 @@ Public Class dFundsSweeping
             Return OpenDataTable(SQry, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 
@@ -89,7 +89,7 @@ Public Class dFundsSweeping
 
             Return OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetValidListForTrf", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetValidListForTrf", gModuleName, True)
         End Try
     End Function
 
@@ -110,7 +110,7 @@ Public Class dFundsSweeping
             End If
             dt = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "SweepInstrExists", gModuleName, True)
+            Throw LANVOVEXError(ex, "SweepInstrExists", gModuleName, True)
         End Try
     End Function
 #End Region

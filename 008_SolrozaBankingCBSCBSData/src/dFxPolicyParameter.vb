@@ -23,7 +23,7 @@ Public Class dFxPolicyParameter
             SQry = "Select * from FxPolicyParameter"
             Return OpenDataTable(SQry, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -45,7 +45,7 @@ Public Class dFxPolicyParameter
 
             Return UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -67,7 +67,7 @@ Public Class dFxPolicyParameter
             If IsNothing(obj) Then Return False
             Return CBool(obj)
         Catch ex As Exception
-            Throw VSTLError(ex, "IsTrfFxPLAcnoinBaseCurrency", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsTrfFxPLAcnoinBaseCurrency", gModuleName, True)
         Finally
             obj = Nothing
         End Try

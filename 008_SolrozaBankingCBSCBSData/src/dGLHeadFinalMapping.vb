@@ -48,7 +48,7 @@ Public Class dGLHeadFinalMapping
 
         Catch ex As Exception
 
-            Throw basGen.VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetRecord", gModuleName, True)
 
         End Try
 
@@ -73,7 +73,7 @@ Public Class dGLHeadFinalMapping
 
         Catch ex As Exception
 
-            Throw basGen.VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
 
         End Try
 
@@ -98,7 +98,7 @@ Public Class dGLHeadFinalMapping
 
         Catch ex As Exception
 
-            Throw basGen.VSTLError(ex, "GetList", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetList", gModuleName, True)
 
         End Try
 
@@ -116,7 +116,7 @@ Public Class dGLHeadFinalMapping
         Try
             ExecuteDelQuery = ExecuteQuery("Delete From GLheadFinalMapping where finalgroupcode = " & pFinalGroupCode & " And SubGroupCode =" & pSubGroupCode & " and SubGroupCode in (Select SubGroupCode From BalanceSheetFinalGroup where GroupId = " & pGroupID & ")", True, 180)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetList", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
 
     End Function
@@ -145,7 +145,7 @@ Public Class dGLHeadFinalMapping
             rs = OpenDataTable(strSQLQuery, TableName, True)
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetListHeadACNo", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetListHeadACNo", gModuleName, True)
 
         End Try
 
@@ -197,7 +197,7 @@ Public Class dGLHeadFinalMapping
             rs = OpenDataTable(strSQLQuery, TableName, True)
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetListHead", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetListHead", gModuleName, True)
 
         End Try
 
@@ -226,7 +226,7 @@ Public Class dGLHeadFinalMapping
 
         Catch ex As Exception
 
-            Throw basGen.VSTLError(ex, "GetList", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetList", gModuleName, True)
 
         End Try
 

@@ -41,7 +41,7 @@ Public Class dGLPL
             mdt = OpenDataTable(mstr, TableName)
             GetList = mdt
         Catch exp As Exception
-            Throw VSTLError(exp, "GetList", gModuleName)
+            Throw LANVOVEXError(exp, "GetList", gModuleName)
         Finally
             mdt = Nothing
         End Try
@@ -59,7 +59,7 @@ Public Class dGLPL
             mdt = OpenDataTable(mstr, TableName)
             GetAccountNatureList = mdt
         Catch exp As Exception
-            Throw VSTLError(exp, "GetList", gModuleName)
+            Throw LANVOVEXError(exp, "GetList", gModuleName)
         End Try
     End Function
 
@@ -77,7 +77,7 @@ Public Class dGLPL
 
             GetRecord = OpenDataTable(mstrSQL, TableName)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecord", gModuleName)
+            Throw LANVOVEXError(exp, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -85,7 +85,7 @@ Public Class dGLPL
         Try
             Return UpdateDataTable(dt)
         Catch exp As Exception
-            Throw VSTLError(exp, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(exp, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -135,7 +135,7 @@ Public Class dGLPL
 
             ' Type 4 splices the base-type bounds into BETWEEN, so they are first reduced to
             ' plain numbers. A non-numeric bound throws FormatException, which surfaces
-            ' through VSTLError.
+            ' through LANVOVEXError.
             If intAcType = 4 Then
                 intFromBaseType = ToNumericList(intFromBaseType)
                 intToBaseType = ToNumericList(intToBaseType)
@@ -548,7 +548,7 @@ EndSQL:
             RecPaymemtRep = rpt.m_Report
 
         Catch exp As Exception
-            Throw VSTLError(exp, "RecPaymemtRep", gModuleName)
+            Throw LANVOVEXError(exp, "RecPaymemtRep", gModuleName)
         Finally
             If Not rsCurrency Is Nothing Then
                 rsCurrency.Rows.Clear()
@@ -868,7 +868,7 @@ EndSQL:
             RecPaymentBaseType = rpt.m_Report
 
         Catch exp As Exception
-            Throw VSTLError(exp, "RecPaymentBaseType", gModuleName)
+            Throw LANVOVEXError(exp, "RecPaymentBaseType", gModuleName)
         Finally
             If Not rsCurrency Is Nothing Then
                 rsCurrency.Rows.Clear()
@@ -1305,7 +1305,7 @@ EndSQL:
             Exit Function
 
         Catch exp As Exception
-            Throw VSTLError(exp, "MonitoryGroupWoseReport", gModuleName)
+            Throw LANVOVEXError(exp, "MonitoryGroupWoseReport", gModuleName)
         Finally
             ' Only the Oracle path names a table to drop.
             If tempTblName <> "" Then DropTableExist(tempTblName, True)
@@ -1350,7 +1350,7 @@ ExitProcedure:
             End If
             mdt = Nothing
         Catch exp As Exception
-            Throw VSTLError(exp, "GetShadowBalances", gModuleName)
+            Throw LANVOVEXError(exp, "GetShadowBalances", gModuleName)
         End Try
     End Sub
 
@@ -1390,7 +1390,7 @@ ExitProcedure:
             ExecuteQuery(msqlstr, True)
 
         Catch exp As Exception
-            Throw VSTLError(exp, "UpdateBalanceThruTrn", gModuleName)
+            Throw LANVOVEXError(exp, "UpdateBalanceThruTrn", gModuleName)
         End Try
     End Function
 
@@ -1537,7 +1537,7 @@ ExitProcedure:
             tempstr += " order by a.acno"
             Return OpenDataTable(tempstr, "CashinTrnsList")
         Catch exp As Exception
-            Throw VSTLError(exp, "GetListForCashInTransit", gModuleName)
+            Throw LANVOVEXError(exp, "GetListForCashInTransit", gModuleName)
         End Try
     End Function
 
@@ -1554,7 +1554,7 @@ ExitProcedure:
             tempstr = "select a.acno,a.name,g.operatedbybranchcode  from accounts a,glpl g ,trncashintransit p where a.acno=g.acno and ISNULL(a.status,0)<>9  and g.accountnature=" & GLAccountNatureheads.GLAccountNature.Transit & "  and p.acno=a.acno  and p.rembrcode= " & pForBranchCode & " and (p.status is null or p.status=0) and (p.recdbybranch=0 or p.recdbybranch is null)" & "  and (p.sendtogateway=0 or p.sendtogateway is null) order by a.acno "
             Return OpenDataTable(tempstr, "GetListForCashInTransitForCancel")
         Catch exp As Exception
-            Throw VSTLError(exp, "GetListForCashInTransitForCancel", gModuleName)
+            Throw LANVOVEXError(exp, "GetListForCashInTransitForCancel", gModuleName)
         End Try
     End Function
 
@@ -1577,7 +1577,7 @@ ExitProcedure:
             mData = OpenDataTable(str, TableName)
             GetGLAccountNature = (mData)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetGLAccountNature", gModuleName)
+            Throw LANVOVEXError(exp, "GetGLAccountNature", gModuleName)
         End Try
 
     End Function
@@ -1607,7 +1607,7 @@ ExitProcedure:
             mData = OpenDataTable(str, TableName)
             GetGLAccountNaturePl = mData
         Catch exp As Exception
-            Throw VSTLError(exp, "GetGLAccountNaturePl", gModuleName)
+            Throw LANVOVEXError(exp, "GetGLAccountNaturePl", gModuleName)
         End Try
 
     End Function
@@ -1901,7 +1901,7 @@ ExitProcedure:
             dtResult = OpenDataTable(tempSql, TableName)
             Return dtResult
         Catch ex As Exception
-            Throw VSTLError(ex, "GetStatementLedgerPrinting", gModuleName)
+            Throw LANVOVEXError(ex, "GetStatementLedgerPrinting", gModuleName)
 
         Finally
             ' The Oracle ledger table is dropped here on success and failure alike. On SQL
@@ -1986,7 +1986,7 @@ ExitProcedure:
             mData = OpenDataTable(mstr, TableName)
             GetGLACNatureWise = (mData)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetGLACNatureWise", gModuleName)
+            Throw LANVOVEXError(exp, "GetGLACNatureWise", gModuleName)
         End Try
     End Function
 
@@ -2006,7 +2006,7 @@ ExitProcedure:
             End If
         Catch exp As Exception
             mdata = Nothing
-            Throw VSTLError(exp, "GetOnlyAcName", gModuleName)
+            Throw LANVOVEXError(exp, "GetOnlyAcName", gModuleName)
         End Try
     End Function
 
@@ -2021,7 +2021,7 @@ ExitProcedure:
                         "  and a.acno = g.acno and a.Actype = " & pType & " and a.acno not in (select Acno from GlplHeadMapping) "
             Return OpenDataTable(mstrOptQ, TableName)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetListHeadACNo", gModuleName)
+            Throw LANVOVEXError(exp, "GetListHeadACNo", gModuleName)
         End Try
     End Function
 
@@ -2050,7 +2050,7 @@ ExitProcedure:
                 CheckRecord = False
             End If
         Catch exp As Exception
-            Throw VSTLError(exp, "CheckRecord", gModuleName)
+            Throw LANVOVEXError(exp, "CheckRecord", gModuleName)
         Finally
             mdataTable = Nothing
         End Try
@@ -2080,7 +2080,7 @@ ExitProcedure:
                         " and bg.Code = " & pBSGroup & "  and G.subgroupauto = " & pBSSubGroup & " "
             Return OpenDataTable(mstrOptQ)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetGLPLRevaluationMappingData", gModuleName)
+            Throw LANVOVEXError(exp, "GetGLPLRevaluationMappingData", gModuleName)
         Finally
             mstrOptQ = ""
         End Try
@@ -2104,7 +2104,7 @@ ExitProcedure:
             End If
             SetGLPLRevaluation = True
         Catch exp As Exception
-            Throw VSTLError(exp, "SetGLPLRevaluation", gModuleName)
+            Throw LANVOVEXError(exp, "SetGLPLRevaluation", gModuleName)
         Finally
             mstrOptQ = ""
         End Try
@@ -2121,7 +2121,7 @@ ExitProcedure:
             If IsNothing(mresult) OrElse IsDBNull(mresult) Then mresult = 0
             IsNonMoneytaryGLPLAccount = IIf(mresult = 1, True, False)
         Catch exp As Exception
-            Throw VSTLError(exp, "IsNonMoneytaryGLPLAccount", gModuleName)
+            Throw LANVOVEXError(exp, "IsNonMoneytaryGLPLAccount", gModuleName)
         Finally
             mresult = Nothing
         End Try
@@ -2148,7 +2148,7 @@ ExitProcedure:
             Return OpenDataTable(mdata.ToString)
 
         Catch exp As Exception
-            Throw VSTLError(exp, "GetAccessAllowEntries", gModuleName)
+            Throw LANVOVEXError(exp, "GetAccessAllowEntries", gModuleName)
         Finally
             If Not mdata Is Nothing Then
                 mdata.Length = 0
@@ -2231,7 +2231,7 @@ ExitProcedure:
 
             UpdateAccessAllowEntries = True
         Catch exp As Exception
-            Throw VSTLError(exp, "UpdateAccessAllowEntries", gModuleName)
+            Throw LANVOVEXError(exp, "UpdateAccessAllowEntries", gModuleName)
         Finally
             ' The snapshot is dropped on success and failure alike.
             DropTableExist(mtmpTab, True)
@@ -2265,7 +2265,7 @@ ExitProcedure:
             End If
             IsAccessAllowByBranch = True
         Catch exp As Exception
-            Throw VSTLError(exp, "IsAccessAllowByBranch", gModuleName)
+            Throw LANVOVEXError(exp, "IsAccessAllowByBranch", gModuleName)
         Finally
             mresult = Nothing
         End Try
@@ -2289,7 +2289,7 @@ ExitProcedure:
                 ValidInterBranchGlAcForReport = False
             End If
         Catch exp As Exception
-            Throw VSTLError(exp, "ValidInterBranchGlAcForReport", gModuleName)
+            Throw LANVOVEXError(exp, "ValidInterBranchGlAcForReport", gModuleName)
         End Try
     End Function
 
@@ -2304,7 +2304,7 @@ ExitProcedure:
                     "from glpl  where acno = " + CStr(dblAcno)
             getIsGLPLInterBranchAc = OpenDataTable(msqlstr)
         Catch exp As Exception
-            Throw VSTLError(exp, "getIsGLPLInterBranchAc", gModuleName)
+            Throw LANVOVEXError(exp, "getIsGLPLInterBranchAc", gModuleName)
         Finally
         End Try
     End Function
@@ -2347,7 +2347,7 @@ ExitProcedure:
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsAccountMonthlyIncomeGL", gModuleName)
+            Throw LANVOVEXError(ex, "IsAccountMonthlyIncomeGL", gModuleName)
         End Try
     End Function
 End Class

@@ -13,7 +13,7 @@ Public Class dGLPLPassingLevels
             strSQL = dbHelper.GetSelectQuery(TableName) & " WHERE AcNo=" & pAcNo & " and Code = " & pPassingLevel & " AND UPPER(CurrencyCode)='" & pCurrencyCode.Trim.ToUpper.Replace("'", "''") & "'"
             Return OpenDataTable(strSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -21,7 +21,7 @@ Public Class dGLPLPassingLevels
         Try
             Return UpdateDataTable(dt)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -48,7 +48,7 @@ Public Class dGLPLPassingLevels
             strSQL = String.Format(strSQL, pAcNo, pCurrencyCode.ToUpper.Replace("'", "''"))
             Return OpenDataTable(strSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAllLevels", gModuleName)
+            Throw LANVOVEXError(ex, "GetAllLevels", gModuleName)
         End Try
     End Function
 
@@ -84,7 +84,7 @@ Public Class dGLPLPassingLevels
             ' With no matching row, ExecuteScalar yields Nothing, which Val reads as 0.
             Return CDec(Val(obj))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetGLPLPassingLimitForUser", gModuleName)
+            Throw LANVOVEXError(ex, "GetGLPLPassingLimitForUser", gModuleName)
         End Try
     End Function
 End Class

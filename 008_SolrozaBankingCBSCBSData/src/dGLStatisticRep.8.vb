@@ -48,7 +48,7 @@ Partial Public Class dGLStatisticRep
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSTMapGrid", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetSTMapGrid", gModuleName, True)
         End Try
     End Function
     Public Property varWorkingDate() As Object

@@ -31,7 +31,7 @@ Public Class dGPRSCreditCardMaster : Inherits DataCommon
             Return OpenDataTable(sSelect, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
 
         End Try
 
@@ -58,7 +58,7 @@ Public Class dGPRSCreditCardMaster : Inherits DataCommon
             Return OpenDataTable(sSelect, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByCardNumberForView", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByCardNumberForView", gModuleName)
 
         End Try
 
@@ -75,7 +75,7 @@ Public Class dGPRSCreditCardMaster : Inherits DataCommon
             Return OpenDataTable(sSelect, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByCardNumber", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByCardNumber", gModuleName)
 
         End Try
 
@@ -108,7 +108,7 @@ Public Class dGPRSCreditCardMaster : Inherits DataCommon
             Return bResult
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 
         End Try
 
@@ -129,7 +129,7 @@ Public Class dGPRSCreditCardMaster : Inherits DataCommon
             Return OpenDataTable(sSelect, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCardNoList", gModuleName)
+            Throw LANVOVEXError(ex, "GetCardNoList", gModuleName)
 
         End Try
 

@@ -28,7 +28,7 @@ Public Class dGPRSCreditCardTrn : Inherits DataCommon
             Return OpenDataTable(sSelect, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
 
         End Try
 
@@ -60,7 +60,7 @@ Public Class dGPRSCreditCardTrn : Inherits DataCommon
             Return bResult
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 
         End Try
 
@@ -116,7 +116,7 @@ Public Class dGPRSCreditCardTrn : Inherits DataCommon
             Return OpenDataTable(sSelect, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLastTenTransactionList", gModuleName)
+            Throw LANVOVEXError(ex, "GetLastTenTransactionList", gModuleName)
 
         End Try
 

@@ -30,7 +30,7 @@ Public Class dGPRSFavourites : Inherits DataCommon
             Return OpenDataTable(sSelect, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
 
         End Try
 
@@ -62,7 +62,7 @@ Public Class dGPRSFavourites : Inherits DataCommon
             Return bResult
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 
         End Try
 
@@ -87,7 +87,7 @@ Public Class dGPRSFavourites : Inherits DataCommon
             Return OpenDataTable(sSelect, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCustomerFavouriteList", gModuleName)
+            Throw LANVOVEXError(ex, "GetCustomerFavouriteList", gModuleName)
 
         End Try
 
@@ -139,7 +139,7 @@ Public Class dGPRSFavourites : Inherits DataCommon
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ExistsInFavourites", gModuleName)
+            Throw LANVOVEXError(ex, "ExistsInFavourites", gModuleName)
 
         End Try
 

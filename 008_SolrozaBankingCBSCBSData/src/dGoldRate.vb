@@ -24,18 +24,18 @@ Public Class dGoldRate
 			End If
 			GetRecord = Me.OpenDataTable(strQuery, dt, TableName, True)
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetRecord", gModuleName, True)
+			Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
 		End Try
 	End Function
 	
 	''' <summary>
-	''' Any save error is rethrown through VSTLError with this method and module name.
+	''' Any save error is rethrown through LANVOVEXError with this method and module name.
 	''' </summary>
 	Public Function InsertUpdateRecord(ByRef dt As DataTable) As Boolean
 		Try
 			Return Me.UpdateDataTable(dt, True)
 		Catch ex As Exception
-			Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+			Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
 		End Try
 	End Function
 	

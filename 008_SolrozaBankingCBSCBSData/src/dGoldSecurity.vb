@@ -27,7 +27,7 @@ Public Class dGoldSecurity
 		
 			GetRecord = Me.OpenDataTable(strQuery, dt, TableName, True)
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetRecord", gModuleName, True)
+			Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
 		End Try
 	End Function
 	
@@ -35,7 +35,7 @@ Public Class dGoldSecurity
 		Try
 			Return Me.UpdateDataTable(dt, True)
 		Catch ex As Exception
-			Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+			Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
 		End Try
 	End Function
 End Class

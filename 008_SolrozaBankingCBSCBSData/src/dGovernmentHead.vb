@@ -29,7 +29,7 @@ Public Class dGovernmentHead
 				GetHeadName = 0
                End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetHeadName", gModuleName, True)
+			Throw LANVOVEXError(ex, "GetHeadName", gModuleName, True)
 		End Try
 	End Function
 	
@@ -52,7 +52,7 @@ Public Class dGovernmentHead
 				GetHeadValue = 0
 			End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetHeadValue", gModuleName, True)
+			Throw LANVOVEXError(ex, "GetHeadValue", gModuleName, True)
 		End Try
 	End Function
 	
@@ -68,7 +68,7 @@ Public Class dGovernmentHead
 		
 			GetRecord = Me.OpenDataTable(strQuery, dt, TableName, True)
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetRecord", gModuleName, True)
+			Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
 		End Try
 	End Function	
 	
@@ -76,7 +76,7 @@ Public Class dGovernmentHead
 		Try
 			Return Me.UpdateDataTable(dt, True)
 		Catch ex As Exception
-			Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+			Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
 		End Try
 	End Function		
 	
@@ -97,7 +97,7 @@ Public Class dGovernmentHead
 			
 			GetList = Me.OpenDataTable(str, TableName, True)
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetList", gModuleName, True)
+			Throw LANVOVEXError(ex, "GetList", gModuleName, True)
 		End Try
 	End Function
 	
@@ -111,7 +111,7 @@ Public Class dGovernmentHead
 			rs = Me.OpenDataTable(str, TableName, True)
 			AutoNo = Val(rs.Rows(0).Item(0))
 		Catch ex As Exception
-			Throw VSTLError(ex, "AutoNo", gModuleName, True)
+			Throw LANVOVEXError(ex, "AutoNo", gModuleName, True)
 		End Try
 	End Function
 End Class

@@ -23,7 +23,7 @@ Public Class dGovernmentSubHead
 		
 			GetRecord = Me.OpenDataTable(strQuery, dt, TableName, True)
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetRecord", gModuleName, True)
+			Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
 		End Try
 	End Function	
 	
@@ -31,7 +31,7 @@ Public Class dGovernmentSubHead
 		Try
 			Return Me.UpdateDataTable(dt, True)
 		Catch ex As Exception
-			Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+			Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
 		End Try
 	End Function
 	
@@ -62,7 +62,7 @@ Public Class dGovernmentSubHead
 			dt = Me.OpenDataTable(str, dt, "", True)
 			GetList = dt
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetList", gModuleName, True)
+			Throw LANVOVEXError(ex, "GetList", gModuleName, True)
 		End Try
 	End Function
 	
@@ -77,7 +77,7 @@ Public Class dGovernmentSubHead
 			
 			GetListForTrn = Me.OpenDataTable(str, TableName, True)
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetListForTrn", gModuleName, True)
+			Throw LANVOVEXError(ex, "GetListForTrn", gModuleName, True)
 		End Try
 	End Function
 	
@@ -91,7 +91,7 @@ Public Class dGovernmentSubHead
 			rs = Me.OpenDataTable(str, TableName, True)
 			AutoNo = Val(rs.Rows(0).Item(0))
 		Catch ex As Exception
-			Throw VSTLError(ex, "AutoNo", gModuleName, True)
+			Throw LANVOVEXError(ex, "AutoNo", gModuleName, True)
 		End Try
 	End Function
 End Class

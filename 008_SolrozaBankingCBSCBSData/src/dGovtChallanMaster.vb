@@ -23,7 +23,7 @@ Public Class dGovtChallanMaster
 			
 			GetRecord = Me.OpenDataTable(strQuery, TableName, True)
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetRecord", gModuleName, True)
+			Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
 		End Try
 	End Function
 	
@@ -31,7 +31,7 @@ Public Class dGovtChallanMaster
 		Try
 			Return Me.UpdateDataTable(rs, True)
 		Catch ex As Exception
-			Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+			Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
 		End Try
 	End Function
 	
@@ -64,7 +64,7 @@ Public Class dGovtChallanMaster
 			
 			GetListBySubHead = OpenDataTable(str, TableName, True)
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetListBySubHead", gModuleName, True)
+			Throw LANVOVEXError(ex, "GetListBySubHead", gModuleName, True)
 		End Try
 	End Function
 End Class

@@ -44,7 +44,7 @@ Public Class dGroupBalanceAccounts : Inherits DataCommon
             Return OpenDataTable(sSelect, dt, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
 
         End Try
 
@@ -63,7 +63,7 @@ Public Class dGroupBalanceAccounts : Inherits DataCommon
 
             Return UpdateDataTable(dt)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
 
     End Function
@@ -80,7 +80,7 @@ Public Class dGroupBalanceAccounts : Inherits DataCommon
             Return OpenDataTable(sSelect, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
 
         End Try
 
@@ -231,7 +231,7 @@ Public Class dGroupBalanceAccounts : Inherits DataCommon
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRsToDisplayReport", gModuleName)
+            Throw LANVOVEXError(ex, "GetRsToDisplayReport", gModuleName)
         End Try
     End Function
 #End Region
@@ -252,7 +252,7 @@ Public Class dGroupBalanceAccounts : Inherits DataCommon
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteRecord", gModuleName)
+            Throw LANVOVEXError(ex, "DeleteRecord", gModuleName)
 
         End Try
 

@@ -15,7 +15,7 @@ Public Class dGuaranteeExtendHistory : Inherits DataCommon
             End If
             Return OpenDataTable(sSQL, TableName, True)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(exp, "GetRecord", gModuleName, True)
         End Try
     End Function
     Public Function GetRecordToRestoreOrgData(ByVal pAcno As Double, ByVal pGuaranteeNo As Integer) As DataTable
@@ -26,7 +26,7 @@ Public Class dGuaranteeExtendHistory : Inherits DataCommon
             sSQL = dbHelper.GetSelectQuery(TableName) & " where Acno=" & pAcno & " and GuaranteeNo=" & pGuaranteeNo & " and (validind is null or validind = 0)"
             Return OpenDataTable(sSQL, TableName, True)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecordToRestoreOrgData", gModuleName, True)
+            Throw LANVOVEXError(exp, "GetRecordToRestoreOrgData", gModuleName, True)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef dt As DataTable) As Boolean
@@ -48,7 +48,7 @@ Public Class dGuaranteeExtendHistory : Inherits DataCommon
             Next
             Return UpdateDataTable(dt, True)
         Catch exp As Exception
-            Throw VSTLError(exp, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(exp, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     Public Function UpdateValidIndicator(ByVal pAcno As Double, ByVal pGuaranteeNo As Int64, _
@@ -64,7 +64,7 @@ Public Class dGuaranteeExtendHistory : Inherits DataCommon
             ' True is returned even when no pending row matched.
             Return True
         Catch exp As Exception
-            Throw VSTLError(exp, "UpdateValidIndicator", gModuleName, True)
+            Throw LANVOVEXError(exp, "UpdateValidIndicator", gModuleName, True)
         End Try
     End Function
 

@@ -14,7 +14,7 @@ Public Class dGuaranteeLimit
             End If
             GetRecord = OpenDataTable(sSql, dt, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -35,7 +35,7 @@ Public Class dGuaranteeLimit
             Next
             InsertUpdateRecord = UpdateDataTable(dt)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -50,7 +50,7 @@ Public Class dGuaranteeLimit
             End If
             GetNextLimitNo = CInt(dt.Rows(0)(0)) + 1
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextLimitNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetNextLimitNo", gModuleName)
         End Try
     End Function
 
@@ -87,7 +87,7 @@ Public Class dGuaranteeLimit
             sSql += AuthWhere
             GetUnAuthorisedList = OpenDataTable(sSql, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedList", gModuleName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedList", gModuleName)
         End Try
     End Function
 
@@ -102,7 +102,7 @@ Public Class dGuaranteeLimit
 
             GetLimitEntryTimeDtl = OpenDataTable(sSql, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLimitEntryTimeDtl", gModuleName)
+            Throw LANVOVEXError(ex, "GetLimitEntryTimeDtl", gModuleName)
         End Try
     End Function
 
@@ -113,7 +113,7 @@ Public Class dGuaranteeLimit
             Return ExecuteScalar("select " & GetIsNullForSQL() & "(LcLimitAmt,0)-" & GetIsNullForSQL() & "(LcUsedLimitAmt,0) from guaranteelimit  where AcNo = " _
                                 & GuaranteeAcNo & " and LimitNo =" & Limitno, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLCAvailableLimit", gModuleName)
+            Throw LANVOVEXError(ex, "GetLCAvailableLimit", gModuleName)
         End Try
     End Function
 
@@ -125,7 +125,7 @@ Public Class dGuaranteeLimit
                                 "(UsedLimit,0) + (" & Amount & "), LcUsedLimitAmt = " & GetIsNullForSQL() & _
                                 "(LcUsedLimitAmt,0) + (" & Amount & ") where AcNo = " & GuaranteeAcNo & " and LimitNo =" & Limitno, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateLCLimit", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateLCLimit", gModuleName)
         End Try
     End Function
 

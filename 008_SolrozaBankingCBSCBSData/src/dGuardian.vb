@@ -14,7 +14,7 @@ Public Class dGuardian
             End If
             GetRecord = OpenDataTable(sSql, dt, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -32,7 +32,7 @@ Public Class dGuardian
             Next
             InsertUpdateRecord = UpdateDataTable(dt)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -44,7 +44,7 @@ Public Class dGuardian
                " Where acno = " & AcNo & " and " & GetIsNullForSQL() & "(depositnumber,0) = " & SerialNumber & " order by auto"
             Return Me.OpenDataTable(sSql, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 
@@ -57,7 +57,7 @@ Public Class dGuardian
             Me.ExecuteQuery(Query, True)
             RemoveContents = True
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveContents", gModuleName)
+            Throw LANVOVEXError(ex, "RemoveContents", gModuleName)
         End Try
     End Function
 
@@ -74,7 +74,7 @@ Public Class dGuardian
                 dtCheque = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextGuardianAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetNextGuardianAuto", gModuleName)
         End Try
     End Function
 #End Region

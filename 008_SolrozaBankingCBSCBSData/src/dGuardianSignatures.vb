@@ -12,7 +12,7 @@ Public Class dGuardianSignatures
 
             GetRecord = OpenDataTable(sSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -28,7 +28,7 @@ Public Class dGuardianSignatures
             Next
             InsertUpdateRecord = UpdateDataTable(rs)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -39,7 +39,7 @@ Public Class dGuardianSignatures
                     "(Status,0) <> 9 and CustNo = " & pCustNoMinor
             GetRecordByCustCode = OpenDataTable(sSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByCustCode", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByCustCode", gModuleName)
         End Try
     End Function
     'If the Signature for the Minor is unauthorised then no Signature entries for the Guardian can be done
@@ -55,7 +55,7 @@ Public Class dGuardianSignatures
                 pUnAuthoAutoNo = oUnAuthoAutoNo
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsEntryUnAuthorised", gModuleName)
+            Throw LANVOVEXError(ex, "IsEntryUnAuthorised", gModuleName)
         End Try
 
     End Function
@@ -71,7 +71,7 @@ Public Class dGuardianSignatures
             ExecuteQuery(sSQL, True)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateStatus", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateStatus", gModuleName)
         End Try
     End Function
 
@@ -87,7 +87,7 @@ Public Class dGuardianSignatures
 
             GetListForGuardianSignAuthorisation = OpenDataTable(sSQL)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForGuardianSignAuthorisation", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForGuardianSignAuthorisation", gModuleName)
         End Try
     End Function
 #End Region

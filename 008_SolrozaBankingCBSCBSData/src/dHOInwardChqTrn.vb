@@ -53,7 +53,7 @@ Public Class dHOInwardChqTrn
             rs = OpenDataTable(strSQLQuery, TableName, True)
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
 
         Return rs
@@ -87,7 +87,7 @@ Public Class dHOInwardChqTrn
             blnRetValue = UpdateDataTable(rs, True)
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
         Return blnRetValue
 
@@ -134,7 +134,7 @@ Public Class dHOInwardChqTrn
             GetListForAuthorisation = OpenDataTable(strSQLQuery, TableName, True)
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetListForAuthorisation", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetListForAuthorisation", gModuleName, True)
         End Try
 
     End Function
@@ -168,7 +168,7 @@ Public Class dHOInwardChqTrn
             rs = OpenDataTable(strSQLQuery, TableName, True)
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetListForValidation", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetListForValidation", gModuleName, True)
         End Try
 
         Return rs
@@ -190,7 +190,7 @@ Public Class dHOInwardChqTrn
             End If
             Return False
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "IsGivenStartNoIssued", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "IsGivenStartNoIssued", gModuleName, True)
         End Try
     End Function
 #End Region

@@ -15,7 +15,7 @@ Public Class dHajAcParameter
             Dim sSQL As String = dbHelper.GetSelectQuery(TableName) & " where upper(CurrencyCode)='" & CurrencyCode.ToUpper.Replace("'", "''") & "'"
             Return OpenDataTable(sSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -23,7 +23,7 @@ Public Class dHajAcParameter
         Try
             Return UpdateDataTable(rs)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -41,7 +41,7 @@ Public Class dHajAcParameter
 
             Return OpenDataTable(sSql, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckHajAcNo", gModuleName)
+            Throw LANVOVEXError(ex, "CheckHajAcNo", gModuleName)
         End Try
     End Function
 
@@ -58,7 +58,7 @@ Public Class dHajAcParameter
 
             Return OpenDataTable(sSql, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckBankHajAcNo", gModuleName)
+            Throw LANVOVEXError(ex, "CheckBankHajAcNo", gModuleName)
         End Try
     End Function
 

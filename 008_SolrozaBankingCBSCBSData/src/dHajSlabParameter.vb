@@ -9,14 +9,14 @@ Public Class dHajSlabParameter
             Dim sSQL As String = dbHelper.GetSelectQuery(TableName) & " where HajType='" & HajType.Replace("'", "''") & "' and upper(CurrencyCode)='" & CurrencyCode.ToUpper.Replace("'", "''") & "'"
             Return OpenDataTable(sSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
         Try
             Return UpdateDataTable(rs)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -25,7 +25,7 @@ Public Class dHajSlabParameter
             Dim sSQL As String = dbHelper.GetSelectQuery(TableName) & " WHERE  upper(CurrencyCode) = '" & CurrencyCode.ToUpper.Replace("'", "''") & "'"
             Return OpenDataTable(sSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 
@@ -40,7 +40,7 @@ Public Class dHajSlabParameter
                                         "' and enddate >='" & WDate.ToString(SQLDATEFORMAT) & "'"
             Return OpenDataTable(sSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -51,7 +51,7 @@ Public Class dHajSlabParameter
         Try
             Return UpdateDataTable(rs)
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteRecord", gModuleName)
+            Throw LANVOVEXError(ex, "DeleteRecord", gModuleName)
         End Try
     End Function
 End Class

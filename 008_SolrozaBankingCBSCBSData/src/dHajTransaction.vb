@@ -9,7 +9,7 @@ Public Class dHajTransaction
             Dim sSQL As String = dbHelper.GetSelectQuery(TableName) & " where Auto=" & pCode
             Return OpenDataTable(sSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -17,7 +17,7 @@ Public Class dHajTransaction
         Try
             Return UpdateDataTable(rs)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -29,7 +29,7 @@ Public Class dHajTransaction
             sSQL = dbHelper.GetSelectQuery(TableName) & " where  " & GetIsNullForSQL() & "(status,0)<>9"
             Return OpenDataTable(sSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 
@@ -48,7 +48,7 @@ Public Class dHajTransaction
             GetAutoNo = BookDt.Rows(0)(0)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAutoNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetAutoNo", gModuleName)
         End Try
     End Function
 
@@ -67,7 +67,7 @@ Public Class dHajTransaction
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByDailyAutoNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByDailyAutoNo", gModuleName)
         End Try
     End Function
 
@@ -78,7 +78,7 @@ Public Class dHajTransaction
                             & " and  TrnDate = '" & CDate(TrnDate).ToString(SQLDATEFORMAT) & "'  "
             Return OpenDataTable(sSql, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByDailyAutoNoTrnDate", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByDailyAutoNoTrnDate", gModuleName)
         End Try
     End Function
 
@@ -91,7 +91,7 @@ Public Class dHajTransaction
             ExecuteQuery(sSql, True)
             Reject = True
         Catch ex As Exception
-            Throw VSTLError(ex, "Reject", gModuleName)
+            Throw LANVOVEXError(ex, "Reject", gModuleName)
         End Try
     End Function
 

@@ -45,7 +45,7 @@ Public Class dHistoryOfRemitCorr
 
         Catch ex As Exception
 
-            Throw basGen.VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetRecord", gModuleName, True)
 
         End Try
 
@@ -86,7 +86,7 @@ Public Class dHistoryOfRemitCorr
 
         Catch ex As Exception
 
-            Throw basGen.VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
 
         End Try
 
@@ -122,7 +122,7 @@ Public Class dHistoryOfRemitCorr
             End If
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "UnAuthoRecordExistsForDD", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "UnAuthoRecordExistsForDD", gModuleName, True)
         End Try
 
         UnAuthoRecordExistsForDD = blnRetValue
@@ -155,7 +155,7 @@ Public Class dHistoryOfRemitCorr
             End If
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "UnAuthoRecordExistsForDD", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "UnAuthoRecordExistsForDD", gModuleName, True)
         End Try
 
         UnAuthoRecordExistsForBC = blnRetValue
@@ -180,7 +180,7 @@ Public Class dHistoryOfRemitCorr
             rs = OpenDataTable(strSQLQuery, TableName, True)
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetUnAuthorisedList", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetUnAuthorisedList", gModuleName, True)
         End Try
 
         Return rs

@@ -48,7 +48,7 @@ Public Class dHoliday
             rs = OpenDataTable(strSQLQuery, TableName, True)
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
 
         Return rs
@@ -82,7 +82,7 @@ Public Class dHoliday
             blnRetValue = UpdateDataTable(rs, True)
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
         Return blnRetValue
     End Function
@@ -102,7 +102,7 @@ Public Class dHoliday
             rs = OpenDataTable(strSQLQuery, TableName, True)
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetList", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
 
         Return rs
@@ -133,7 +133,7 @@ Public Class dHoliday
             End If
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetNextHolidayCode", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetNextHolidayCode", gModuleName, True)
         End Try
 
     End Function

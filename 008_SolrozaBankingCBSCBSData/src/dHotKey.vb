@@ -46,7 +46,7 @@ Public Class dHotKey
 
         Catch ex As Exception
 
-            Throw basGen.VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetRecord", gModuleName, True)
 
         End Try
 
@@ -71,7 +71,7 @@ Public Class dHotKey
 
         Catch ex As Exception
 
-            Throw basGen.VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
 
         End Try
 
@@ -98,7 +98,7 @@ Public Class dHotKey
 
         Catch ex As Exception
 
-            Throw basGen.VSTLError(ex, "GetList", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetList", gModuleName, True)
 
         End Try
 

@@ -48,7 +48,7 @@ Public Class dHotKeyUser
 
         Catch ex As Exception
 
-            Throw basGen.VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetRecord", gModuleName, True)
 
         End Try
 
@@ -73,7 +73,7 @@ Public Class dHotKeyUser
 
         Catch ex As Exception
 
-            Throw basGen.VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
 
         End Try
 
@@ -104,7 +104,7 @@ Public Class dHotKeyUser
 
         Catch ex As Exception
 
-            Throw basGen.VSTLError(ex, "GetList", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetList", gModuleName, True)
 
         End Try
 
@@ -143,7 +143,7 @@ Public Class dHotKeyUser
 
         Catch ex As Exception
 
-            Throw basGen.VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetRecord", gModuleName, True)
 
         End Try
 

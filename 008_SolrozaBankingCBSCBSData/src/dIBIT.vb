@@ -8,7 +8,7 @@ Imports System.Data.OracleClient
 
 ''' <summary>
 ''' Data access for the IBIT table. Queries are built by concatenating argument values into SQL
-''' text, and each error is rethrown through VSTLError with the method name.
+''' text, and each error is rethrown through LANVOVEXError with the method name.
 ''' </summary>
 Public Class dIBIT
     Inherits DataCommon
@@ -46,7 +46,7 @@ Public Class dIBIT
             Return OpenDataTable(StrSelectQuery, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAutoNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByAutoNo", gModuleName, True)
         End Try
     End Function
 
@@ -64,7 +64,7 @@ Public Class dIBIT
             Return OpenDataTable(StrSelectQuery, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -93,7 +93,7 @@ Public Class dIBIT
             End If
             Return OpenDataTable(StrSelectQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForResponse", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordForResponse", gModuleName, True)
         End Try
     End Function
 
@@ -125,7 +125,7 @@ Public Class dIBIT
 
             Return UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -150,7 +150,7 @@ Public Class dIBIT
                 Return (pDt)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedList", gModuleName, True)
         End Try
     End Function
 
@@ -174,7 +174,7 @@ Public Class dIBIT
             StrQuery &= " order by a.year,a.IBITNo "
             Return OpenDataTable(StrQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToSplit", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListToSplit", gModuleName, True)
         End Try
     End Function
 
@@ -197,7 +197,7 @@ Public Class dIBIT
             End If
             Return SplitIBITNumber
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSplitIBITNoFromOriginateIBITNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetSplitIBITNoFromOriginateIBITNo", gModuleName, True)
         Finally
             dt = Nothing
         End Try
@@ -215,7 +215,7 @@ Public Class dIBIT
 
             Return OpenDataTable(StrSelectQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPendingResponseList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetPendingResponseList", gModuleName, True)
         End Try
     End Function
 
@@ -233,7 +233,7 @@ Public Class dIBIT
             StrQuery &= " order by a.year,a.IBITNo "
             Return OpenDataTable(StrQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForIBITSplitAutho", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForIBITSplitAutho", gModuleName, True)
         End Try
     End Function
 
@@ -252,7 +252,7 @@ Public Class dIBIT
             StrQuery &= " order by a.year,a.IBITNo "
             Return OpenDataTable(StrQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSplittedRecords", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetSplittedRecords", gModuleName, True)
         End Try
     End Function
 
@@ -320,7 +320,7 @@ Public Class dIBIT
             End Select
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateSplittedRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateSplittedRecord", gModuleName, True)
         Finally
             sqlStr = Nothing
         End Try

@@ -37,19 +37,19 @@ Public Class dIBMenuRights
             Return OpenDataTable(str, TableName, True)
 
         Catch expErr As Exception
-            ' Every failure is rethrown through VSTLError, tagged with the method and module
+            ' Every failure is rethrown through LANVOVEXError, tagged with the method and module
             ' name.
-            Throw VSTLError(expErr, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(expErr, "GetRecord", gModuleName, True)
         End Try
     End Function
     Public Function InsertUpdateRecord( _
         ByRef rs As DataTable) As Boolean
         Try
-            ' Saves whatever the caller has changed in rs; failures go through VSTLError like
+            ' Saves whatever the caller has changed in rs; failures go through LANVOVEXError like
             ' the reads.
             Return UpdateDataTable(rs, True)
         Catch expErr As Exception
-            Throw VSTLError(expErr, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(expErr, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -163,7 +163,7 @@ Public Class dIBMenuRights
             Return CType(obj, String)
 
         Catch expErr As Exception
-            Throw VSTLError(expErr, "GetMenuAccessRigths", gModuleName, True)
+            Throw LANVOVEXError(expErr, "GetMenuAccessRigths", gModuleName, True)
         Finally
             tQuery = Nothing
             obj = Nothing

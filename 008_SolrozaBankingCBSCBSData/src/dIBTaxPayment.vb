@@ -35,7 +35,7 @@ Public Class dIBTaxPayment
             Return OpenDataTable(str, TableName, True)
 
         Catch expErr As Exception
-            Throw VSTLError(expErr, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(expErr, "GetRecord", gModuleName, True)
         End Try
     End Function
     Public Function InsertUpdateRecord( _
@@ -43,7 +43,7 @@ Public Class dIBTaxPayment
         Try
             Return UpdateDataTable(rs, True)
         Catch expErr As Exception
-            Throw VSTLError(expErr, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(expErr, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -52,7 +52,7 @@ Public Class dIBTaxPayment
             ' Returns every row and column of taxmaster, with no filter.
             Return OpenDataTable("select * from taxmaster", TableName, True)
         Catch expErr As Exception
-            Throw VSTLError(expErr, "GetTaxMaster", gModuleName, True)
+            Throw LANVOVEXError(expErr, "GetTaxMaster", gModuleName, True)
         End Try
     End Function
 

@@ -35,16 +35,16 @@ Public Class dIBTrnLmtMaster
             Return OpenDataTable(str, TableName, True)
 
         Catch expErr As Exception
-            Throw VSTLError(expErr, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(expErr, "GetRecord", gModuleName, True)
         End Try
     End Function
     Public Function InsertUpdateRecord( _
         ByRef rs As DataTable) As Boolean
         Try
-            ' Saves the caller's pending changes; failures are rethrown through VSTLError.
+            ' Saves the caller's pending changes; failures are rethrown through LANVOVEXError.
             Return UpdateDataTable(rs, True)
         Catch expErr As Exception
-            Throw VSTLError(expErr, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(expErr, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 End Class

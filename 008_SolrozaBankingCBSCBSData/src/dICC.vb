@@ -39,7 +39,7 @@ Public Class dICC
             GetRecord = OpenDataTable(sSql, vcIccTable, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
@@ -47,7 +47,7 @@ Public Class dICC
             InsertUpdateRecord = UpdateDataTable(rs, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     Public Function fGetList(ByVal pListType As EnumClass.EnICCOperationType, ByVal pBranchCode As Integer, Optional ByVal pICCType As Integer = 0) As DataTable
@@ -103,7 +103,7 @@ Public Class dICC
 
             fGetList = OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "fGetList", gModuleName, True)
         End Try
     End Function
 
@@ -127,7 +127,7 @@ Public Class dICC
                 Return IIf(IsDBNull(rs.Rows(0).Item(0)), 0, rs.Rows(0).Item(0))
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthoList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUnAuthoList", gModuleName, True)
         End Try
     End Function
     Public Function fIsOCCInICC(ByVal pBranchCode As Integer, ByVal pOCCNo As Integer, _
@@ -139,7 +139,7 @@ Public Class dICC
 
             fIsOCCInICC = OpenDataTable(sSql, vcIccTable, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "fIsOCCInICC", gModuleName, True)
+            Throw LANVOVEXError(ex, "fIsOCCInICC", gModuleName, True)
         End Try
     End Function
     Public Function GetRecordForMultipeEntry(ByVal pBranchCode As Integer, ByVal pBillsType As Short, _
@@ -159,7 +159,7 @@ Public Class dICC
             GetRecordForMultipeEntry = OpenDataTable(sSql, vcIccTable, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForMultipeEntry", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordForMultipeEntry", gModuleName, True)
         End Try
     End Function
 
@@ -225,7 +225,7 @@ Public Class dICC
 
             UpdateICCMarkasRemit = True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateICCMarkasRemit", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateICCMarkasRemit", gModuleName, True)
         Finally
             obj = Nothing
             ObjBill = Nothing
@@ -243,7 +243,7 @@ Public Class dICC
             sSql = dbHelper.GetSelectQuery(TableName) & " where BatchId = " & pBatchId & " and (iccindicator is null or iccindicator<>9) "
             Return OpenDataTable(sSql, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetICCListByBatchId", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetICCListByBatchId", gModuleName, True)
         End Try
 
     End Function
@@ -259,7 +259,7 @@ Public Class dICC
              " From ICCSlipEntry ise where BranchCode = " & pBranchCode & " and Status=0 "
             Return OpenDataTable(sSql, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetICCPendingBatchList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetICCPendingBatchList", gModuleName, True)
         End Try
 
     End Function
@@ -271,7 +271,7 @@ Public Class dICC
             " From ICCSlipEntry where BatchId = " & pBatchId & " and status <> 9"
             Return OpenDataTable(sSql, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetICCPendingBatchList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetICCPendingBatchList", gModuleName, True)
         End Try
     End Function
     Public Function InsertUpdateICCBatchEntry(ByVal dt As DataTable) As Boolean
@@ -300,7 +300,7 @@ Public Class dICC
             dt.TableName = "ICCSlipEntry"
             Return UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateICCBatchEntry", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateICCBatchEntry", gModuleName, True)
         End Try
     End Function
     Public Function UpdateICCBatchAmount(ByVal pBatchId As Long, ByVal pAmount As Decimal) As Boolean
@@ -308,7 +308,7 @@ Public Class dICC
             ExecuteQuery("UPDATE ICCSlipEntry SET SlipAmount=" & pAmount & " WHERE BatchId=" & pBatchId, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateICCBatchAmount", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateICCBatchAmount", gModuleName, True)
         End Try
     End Function
     Public Function UpdateICCBatchTotalCheque(ByVal pBatchId As Long, ByVal ptotCheque As Decimal) As Boolean
@@ -316,7 +316,7 @@ Public Class dICC
             ExecuteQuery("UPDATE ICCSlipEntry SET TotalCheques=" & ptotCheque & " WHERE BatchId=" & pBatchId, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateICCBatchTotalCheque", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateICCBatchTotalCheque", gModuleName, True)
         End Try
     End Function
     Public Function UpdateICCBatchStatus(ByVal pBatchId As Long, ByVal pStatus As Decimal) As Boolean
@@ -324,7 +324,7 @@ Public Class dICC
             ExecuteQuery("UPDATE ICCSlipEntry SET Status=" & pStatus & " WHERE BatchId=" & pBatchId, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateICCBatchStatus", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateICCBatchStatus", gModuleName, True)
         End Try
     End Function
     Public Function UpdateClearingTrnForCancellation(ByVal pAcno As Double, ByVal pTrnDate As Date, ByVal mParticulars As String) As Boolean
@@ -339,7 +339,7 @@ Public Class dICC
                                      " and authorised = 1" & " and " & GetIsNullForSQL() & "(lotno,0)= 0 ", True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateClearingTrnForCancellation", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateClearingTrnForCancellation", gModuleName, True)
         End Try
     End Function
     Public Function IsLotGenerateForICC(ByVal pAcno As Double, ByVal pTrnDate As Date, ByVal mParticulars As String) As Boolean
@@ -363,7 +363,7 @@ Public Class dICC
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsLotGenerateForICC", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsLotGenerateForICC", gModuleName, True)
         End Try
     End Function
 
@@ -404,7 +404,7 @@ Public Class dICC
             End If
             GetICCRealizationRecords = OpenDataTable(strBuilder.ToString, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetICCRealizationRecords", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetICCRealizationRecords", gModuleName, True)
         Finally
             strBuilder = Nothing
         End Try
@@ -431,7 +431,7 @@ Public Class dICC
                 OwnBrICCRealiseorRemtPending = obj
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "OwnBrICCRealiseorRemtPending", gModuleName, True)
+            Throw LANVOVEXError(ex, "OwnBrICCRealiseorRemtPending", gModuleName, True)
         End Try
     End Function
     Public Function OwnBrICCRealiseorRemtPendingOther(ByVal pBranchCode As Integer, ByVal pDespatchSchDate As Object) As Integer
@@ -451,7 +451,7 @@ Public Class dICC
                 OwnBrICCRealiseorRemtPendingOther = obj
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "OwnBrICCRealiseorRemtPendingOther", gModuleName, True)
+            Throw LANVOVEXError(ex, "OwnBrICCRealiseorRemtPendingOther", gModuleName, True)
         End Try
     End Function
 End Class

@@ -4,7 +4,7 @@ Option Explicit On
 Imports Solroza.Banking.CBS.Enums
 
 ''' <summary>
-''' Data access for the ITAXRatePattern table. Every method wraps failures with VSTLError under this
+''' Data access for the ITAXRatePattern table. Every method wraps failures with LANVOVEXError under this
 ''' module name, so callers see that wrapped error instead of the raw one.
 ''' </summary>
 Public Class dITAXPattern
@@ -35,7 +35,7 @@ Public Class dITAXPattern
 
             GetRecord = OpenDataTable(sPQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -43,7 +43,7 @@ Public Class dITAXPattern
         Try
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     Public Function GetRecordByDateCondition(ByVal intPatternCd As Short, ByVal vEffectiveFrom As Date) As DataTable
@@ -60,7 +60,7 @@ Public Class dITAXPattern
             End If
             GetRecordByDateCondition = OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByDateCondition", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByDateCondition", gModuleName, True)
         End Try
     End Function
     Public Function GetList() As DataTable
@@ -79,7 +79,7 @@ Public Class dITAXPattern
             End If
             GetList = OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
     Public Function GetListForEdit() As DataTable
@@ -95,7 +95,7 @@ Public Class dITAXPattern
 
             GetListForEdit = OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -114,7 +114,7 @@ Public Class dITAXPattern
 
         Try
             ' Reads dt.Rows(0) unconditionally, so a missing branch record raises an error, which
-            ' is then wrapped by VSTLError.
+            ' is then wrapped by LANVOVEXError.
             dt = dbBranch.GetRecord(pBranchCode, Nothing)
 
             If Not IsDBNull(dt.Rows(0).Item("UserDeptWiseAutho")) Then
@@ -140,7 +140,7 @@ Public Class dITAXPattern
 
             GetListForAuthorisation = OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthorisation", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForAuthorisation", gModuleName, True)
         End Try
     End Function
     Public Function GetRecordForPatternAndDate(ByVal pPattern As Integer, ByVal pDate As Object) As DataTable
@@ -152,7 +152,7 @@ Public Class dITAXPattern
 
             GetRecordForPatternAndDate = OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForPatternAndDate", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordForPatternAndDate", gModuleName, True)
         End Try
     End Function
     Public Function CheckDuplicate(ByVal ITaxNo As Short, ByVal StDate As Date) As Boolean
@@ -169,7 +169,7 @@ Public Class dITAXPattern
                 CheckDuplicate = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckDuplicate", gModuleName, True)
+            Throw LANVOVEXError(ex, "CheckDuplicate", gModuleName, True)
         Finally
             Tb = Nothing
         End Try
@@ -187,7 +187,7 @@ Public Class dITAXPattern
                 CheckDuplicatePattern = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckDuplicate", gModuleName, True)
+            Throw LANVOVEXError(ex, "CheckDuplicate", gModuleName, True)
         Finally
             Tb = Nothing
         End Try
@@ -224,7 +224,7 @@ Public Class dITAXPattern
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRateAndLimit", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRateAndLimit", gModuleName, True)
 
         Finally
             ' t is still Nothing if the error happened before OpenDataTable returned.

@@ -18,7 +18,7 @@ Public Class dIWChqDetails
 
             If IsNothing(sQuery) Then
                 ' pTrnDate must convert with CDate. If it does not, the resulting error is wrapped
-                ' by VSTLError.
+                ' by LANVOVEXError.
                 sPQuery = dbHelper.GetSelectQuery(TableName) & " where auto=" & pAuto & " and trndate='" & CDate(pTrnDate).ToString(SQLDATEFORMAT(False)) & "' and branchcode=" & pBranchCode
             Else
                 sPQuery = CStr(sQuery)
@@ -26,7 +26,7 @@ Public Class dIWChqDetails
 
             GetRecord = OpenDataTable(sPQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 #End Region
@@ -48,7 +48,7 @@ Public Class dIWChqDetails
 
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -67,7 +67,7 @@ Public Class dIWChqDetails
             End If
             Tb = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextAuto", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNextAuto", gModuleName, True)
         End Try
     End Function
 
@@ -87,7 +87,7 @@ Public Class dIWChqDetails
             GetListForAuthoriseByBranch = OpenDataTable(sSelStr, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthoriseByBranch", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForAuthoriseByBranch", gModuleName, True)
         End Try
 
     End Function
@@ -104,7 +104,7 @@ Public Class dIWChqDetails
             GetListForBranch = OpenDataTable(sSelStr, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForBranch", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForBranch", gModuleName, True)
         End Try
 
     End Function
@@ -122,7 +122,7 @@ Public Class dIWChqDetails
             ' False.
             MarkRecdByBranch = True
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkRecdByBranch", gModuleName, True)
+            Throw LANVOVEXError(ex, "MarkRecdByBranch", gModuleName, True)
 
         End Try
     End Function

@@ -22,7 +22,7 @@ Public Class dInspectionAllocation
 
             Return OpenDataTable(sSelectQuery, tablename, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -44,7 +44,7 @@ Public Class dInspectionAllocation
             Next mRow
             Return UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -64,7 +64,7 @@ Public Class dInspectionAllocation
             tempTable = OpenDataTable(mQuery, tablename, True)
             Return tempTable.Rows(0)("InspAuto")
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAutoNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAutoNo", gModuleName, True)
         End Try
     End Function
 
@@ -80,7 +80,7 @@ Public Class dInspectionAllocation
             Return OpenDataTable(mQuery, tablename, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 End Class

@@ -31,7 +31,7 @@ Public Class dInsuranceAcMapping
 
             Return OpenDataTable(l_sSQL, dt, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -51,7 +51,7 @@ Public Class dInsuranceAcMapping
             Next
             Return UpdateDataTable(dt)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -72,7 +72,7 @@ Public Class dInsuranceAcMapping
 
             Return OpenDataTable(sQuery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 
@@ -83,7 +83,7 @@ Public Class dInsuranceAcMapping
             ExecuteQuery("Delete from InsuranceAcMapping where Auto = " & pAuto)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteRecord", gModuleName)
+            Throw LANVOVEXError(ex, "DeleteRecord", gModuleName)
         End Try
     End Function
 

@@ -210,9 +210,9 @@ Partial Public Class dIntAdvice
             ' bound returns an empty table, not an error.
             fGetCrPattern = OpenDataTable(mSQLStr, TableName, True)
         Catch ex As Exception
-            ' The exception is rethrown as whatever VSTLError returns, given this method's name
+            ' The exception is rethrown as whatever LANVOVEXError returns, given this method's name
             ' and gModuleName. Every method below follows the same pattern.
-            Throw VSTLError(ex, "fGetCrPattern", gModuleName, True)
+            Throw LANVOVEXError(ex, "fGetCrPattern", gModuleName, True)
         End Try
 
     End Function
@@ -263,7 +263,7 @@ Partial Public Class dIntAdvice
             End If
             fGetFLDSIQ = OpenDataTable(SQLStr, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetFLDSIQ", gModuleName, True)
+            Throw LANVOVEXError(ex, "fGetFLDSIQ", gModuleName, True)
         End Try
 
     End Function
@@ -308,7 +308,7 @@ Partial Public Class dIntAdvice
             End If
             fGetPLRPattern = OpenDataTable(mSQLStr, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetPLRPattern", gModuleName, True)
+            Throw LANVOVEXError(ex, "fGetPLRPattern", gModuleName, True)
         End Try
 
     End Function
@@ -362,7 +362,7 @@ Partial Public Class dIntAdvice
             End If
             fGetDrPattern = OpenDataTable(SQLStr, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetDrPattern", gModuleName, True)
+            Throw LANVOVEXError(ex, "fGetDrPattern", gModuleName, True)
         End Try
 
     End Function
@@ -418,7 +418,7 @@ Partial Public Class dIntAdvice
             End If
             fGetPenalPattern = OpenDataTable(SQLStr, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetPenalPattern", gModuleName, True)
+            Throw LANVOVEXError(ex, "fGetPenalPattern", gModuleName, True)
         End Try
 
     End Function
@@ -475,7 +475,7 @@ Partial Public Class dIntAdvice
             End If
             fGetAgClPattern = OpenDataTable(mSQLStr, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetAgClPattern", gModuleName, True)
+            Throw LANVOVEXError(ex, "fGetAgClPattern", gModuleName, True)
         End Try
 
     End Function
@@ -509,7 +509,7 @@ Partial Public Class dIntAdvice
 
             fGetIntDistribution = OpenDataTable(SQLStr, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetIntDistribution", gModuleName, True)
+            Throw LANVOVEXError(ex, "fGetIntDistribution", gModuleName, True)
         End Try
 
     End Function
@@ -524,7 +524,7 @@ Partial Public Class dIntAdvice
 
             fGetIntAppliedDetails = OpenDataTable(SQLStr, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetIntAppliedDetails", gModuleName, True)
+            Throw LANVOVEXError(ex, "fGetIntAppliedDetails", gModuleName, True)
         End Try
 
     End Function
@@ -597,7 +597,7 @@ Partial Public Class dIntAdvice
                 fGetOrderByStr = pFinalStr
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetOrderByStr", gModuleName, True)
+            Throw LANVOVEXError(ex, "fGetOrderByStr", gModuleName, True)
         End Try
 
     End Function
@@ -684,7 +684,7 @@ Partial Public Class dIntAdvice
 
             fGetCrPatternHist = OpenDataTable(SQLStr, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetCrPatternHist", gModuleName, True)
+            Throw LANVOVEXError(ex, "fGetCrPatternHist", gModuleName, True)
         End Try
 
     End Function
@@ -759,7 +759,7 @@ Partial Public Class dIntAdvice
 
             fGetFLDSIQPatternHist = OpenDataTable(SQLStr, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetFLDSIQPatternHist", gModuleName, True)
+            Throw LANVOVEXError(ex, "fGetFLDSIQPatternHist", gModuleName, True)
         End Try
 
     End Function
@@ -815,7 +815,7 @@ Partial Public Class dIntAdvice
 
             fGetPLRPatternHist = OpenDataTable(SQLStr, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetPLRPatternHist", gModuleName, True)
+            Throw LANVOVEXError(ex, "fGetPLRPatternHist", gModuleName, True)
         End Try
 
     End Function
@@ -870,7 +870,7 @@ Partial Public Class dIntAdvice
 
             fGetSBCAIntPaidDetails = OpenDataTable(SQLStr, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetSBCAIntPaidDetails", gModuleName, True)
+            Throw LANVOVEXError(ex, "fGetSBCAIntPaidDetails", gModuleName, True)
         End Try
 
     End Function
@@ -955,7 +955,7 @@ Partial Public Class dIntAdvice
 
             fGetCCODLNIntPaidDetails = OpenDataTable(SQLStr, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetCCODLNIntPaidDetails", gModuleName, True)
+            Throw LANVOVEXError(ex, "fGetCCODLNIntPaidDetails", gModuleName, True)
         End Try
 
     End Function
@@ -988,7 +988,7 @@ Partial Public Class dIntAdvice
 
             fGetForwardInt = OpenDataTable(SQLStr, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetForwardInt", gModuleName, True)
+            Throw LANVOVEXError(ex, "fGetForwardInt", gModuleName, True)
         End Try
 
     End Function
@@ -1009,7 +1009,7 @@ Partial Public Class dIntAdvice
                 " I.BranchCode = Br.Code AND I.IntApplyDate = '" & GetDateStringForSQL(RepDate, False) & "' AND Br.Code BETWEEN " & StartBranch & " AND " & EndBranch & " ORDER BY Br.Code"
             fBrAcTypeWiseSummary = OpenDataTable(SQLStr, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "fBrAcTypeWiseSummary", gModuleName, True)
+            Throw LANVOVEXError(ex, "fBrAcTypeWiseSummary", gModuleName, True)
         End Try
 
     End Function
@@ -1039,7 +1039,7 @@ Partial Public Class dIntAdvice
             fAcTypeBrWiseSummary = OpenDataTable(SQLStr, TableName, True)
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "fAcTypeBrWiseSummary", gModuleName, True)
+            Throw LANVOVEXError(ex, "fAcTypeBrWiseSummary", gModuleName, True)
         End Try
 
     End Function
@@ -1075,7 +1075,7 @@ Partial Public Class dIntAdvice
 
             DrIntPaidDetails = OpenDataTable(SQLStr, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "DrIntPaidDetails", gModuleName, True)
+            Throw LANVOVEXError(ex, "DrIntPaidDetails", gModuleName, True)
         End Try
 
     End Function
@@ -1116,7 +1116,7 @@ Partial Public Class dIntAdvice
 
             CrIntPaidDetails = OpenDataTable(SQLStr, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "CrIntPaidDetails", gModuleName, True)
+            Throw LANVOVEXError(ex, "CrIntPaidDetails", gModuleName, True)
         End Try
 
     End Function
@@ -1139,7 +1139,7 @@ Partial Public Class dIntAdvice
             GetDataForZeroInterest = OpenDataTable(SQLStr, TableName, True)
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDataForZeroInterest", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetDataForZeroInterest", gModuleName, True)
         End Try
 
     End Function

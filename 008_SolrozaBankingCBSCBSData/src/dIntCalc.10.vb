@@ -375,7 +375,7 @@ Partial Public Class dIntCalc
             ExecuteQuery("select * from bankparameters where 1=2", True, 180)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateDailySavingCalTable", gModuleName, True)
+            Throw LANVOVEXError(ex, "GenerateDailySavingCalTable", gModuleName, True)
 
         Finally
             rsCalDtls = Nothing
@@ -413,7 +413,7 @@ Partial Public Class dIntCalc
 
             rsLoanRepay = OpenDataTable(sqlstring, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetInterestTrnForAcNoNDate", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetInterestTrnForAcNoNDate", gModuleName, True)
         End Try
         Return rsLoanRepay
 
@@ -443,7 +443,7 @@ Partial Public Class dIntCalc
             sqlstring.Append("order by  SerialNo")
             rsLoanRepay = OpenDataTable(sqlstring.ToString(), "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLoanRepay", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetLoanRepay", gModuleName, True)
         Finally
             sqlstring = Nothing
         End Try
@@ -472,7 +472,7 @@ Partial Public Class dIntCalc
             rsTrnLoan = OpenDataTable(sqlstring.ToString(), "", True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTrnLoanDetails", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetTrnLoanDetails", gModuleName, True)
         Finally
             sqlstring = Nothing
         End Try
@@ -502,7 +502,7 @@ Partial Public Class dIntCalc
             rsTrnLoan = OpenDataTable(sqlstring.ToString(), "", True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTrnLoanDetailsAtStdate", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetTrnLoanDetailsAtStdate", gModuleName, True)
         Finally
             sqlstring = Nothing
         End Try
@@ -532,7 +532,7 @@ Partial Public Class dIntCalc
             Return CDec(objPaidPrin)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPaidPrincipleAmount", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetPaidPrincipleAmount", gModuleName, True)
         Finally
             sqlstring = Nothing
         End Try

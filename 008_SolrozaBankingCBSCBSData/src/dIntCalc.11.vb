@@ -31,7 +31,7 @@ Partial Public Class dIntCalc
             ExecuteQuery(strSql.ToString, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateLoanIntApplyAmt", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateLoanIntApplyAmt", gModuleName)
         Finally
             strSql = Nothing
         End Try
@@ -45,7 +45,7 @@ Partial Public Class dIntCalc
             strSQL = strSQL & " LR.PaymentDate is null  and LR.InstalmentDate <= '" & GetDateStringForSQL(dtWorkingdate, False) & "' order by InstalmentDate"
             Return OpenDataTable(strSQL, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLoanRepayForPenal", gModuleName)
+            Throw LANVOVEXError(ex, "GetLoanRepayForPenal", gModuleName)
         End Try
     End Function
     Public Function GetLoanRepayForPenalFORBMA(ByVal dblacno As Double, ByVal dtWorkingdate As Date) As DataTable
@@ -55,7 +55,7 @@ Partial Public Class dIntCalc
             strSQL = strSQL & " LR.PaymentDate is null  and LR.InstalmentDate <= '" & GetDateStringForSQL(dtWorkingdate, False) & "' order by InstalmentDate"
             Return OpenDataTable(strSQL, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLoanRepayForPenal", gModuleName)
+            Throw LANVOVEXError(ex, "GetLoanRepayForPenal", gModuleName)
         End Try
     End Function
 
@@ -75,7 +75,7 @@ Partial Public Class dIntCalc
             End If
             ExecuteQuery(strSql.ToString, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateLoanIntApplyAmt", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateLoanIntApplyAmt", gModuleName)
         Finally
             strSql = Nothing
         End Try
@@ -87,7 +87,7 @@ Partial Public Class dIntCalc
             strSql = "Update accountmaster set penalinterest=" & decPenalInt & " where acno =" & pdblAcNo
             ExecuteQuery(strSql, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdatePenalIntFORBMA", gModuleName)
+            Throw LANVOVEXError(ex, "UpdatePenalIntFORBMA", gModuleName)
         Finally
 
         End Try
@@ -99,7 +99,7 @@ Partial Public Class dIntCalc
             strSql = "Update loanrepaymentsschedule set lastpenalcalcdate='" & GetDateStringForSQL(dtPenalAppDate, False) & "' where acno =" & pdblAcNo & " and serialno=" & intSrNo
             ExecuteQuery(strSql, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdatePenalIntFORBMA", gModuleName)
+            Throw LANVOVEXError(ex, "UpdatePenalIntFORBMA", gModuleName)
         Finally
 
         End Try
@@ -141,7 +141,7 @@ Partial Public Class dIntCalc
             End Select
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLoanRepaymentForDrIntCalc", gModuleName)
+            Throw LANVOVEXError(ex, "GetLoanRepaymentForDrIntCalc", gModuleName)
         End Try
     End Function
 
@@ -159,7 +159,7 @@ Partial Public Class dIntCalc
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "getReceivableProductForAcno", gModuleName)
+            Throw LANVOVEXError(ex, "getReceivableProductForAcno", gModuleName)
         End Try
     End Function
 
@@ -177,7 +177,7 @@ Partial Public Class dIntCalc
             strSQL = strSQL & " order by a.AcType,a.acno "
             Return OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "sGetRsForIntCalCFA", gModuleName)
+            Throw LANVOVEXError(ex, "sGetRsForIntCalCFA", gModuleName)
         End Try
     End Function
     Public Function sGetRsForCFAIntCal(ByVal pFromBr As Integer, ByVal pToBr As Integer, ByVal mAcType As String) As DataTable
@@ -193,7 +193,7 @@ Partial Public Class dIntCalc
             strSQL = strSQL & " order by a.AcType,a.acno "
             Return OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "sGetRsForCFAIntCal", gModuleName)
+            Throw LANVOVEXError(ex, "sGetRsForCFAIntCal", gModuleName)
         End Try
     End Function
     Public Function sGetRsForCFAIntCalSubtype(ByVal pFromBr As Integer, ByVal pToBr As Integer, ByVal mAcType As String, ByVal mIsBorrowing As Boolean) As DataTable
@@ -215,7 +215,7 @@ Partial Public Class dIntCalc
             strSQL = strSQL & " order by a.AcType,a.acno "
             Return OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "sGetRsForCFAIntCalSubtype", gModuleName)
+            Throw LANVOVEXError(ex, "sGetRsForCFAIntCalSubtype", gModuleName)
         End Try
     End Function
 
@@ -236,7 +236,7 @@ Partial Public Class dIntCalc
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateTempTableForValueDate", gModuleName)
+            Throw LANVOVEXError(ex, "GenerateTempTableForValueDate", gModuleName)
         End Try
     End Function
 
@@ -254,7 +254,7 @@ Partial Public Class dIntCalc
                 Return CDec(objData)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "getInterestAmountForAB", gModuleName)
+            Throw LANVOVEXError(ex, "getInterestAmountForAB", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -275,7 +275,7 @@ Partial Public Class dIntCalc
             End If
             Return objData
         Catch ex As Exception
-            Throw VSTLError(ex, "getLastPayInstDate", gModuleName)
+            Throw LANVOVEXError(ex, "getLastPayInstDate", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -292,7 +292,7 @@ Partial Public Class dIntCalc
             Return OpenDataTable(strSQL, "", True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "getReceivableProductForAcnoNew", gModuleName)
+            Throw LANVOVEXError(ex, "getReceivableProductForAcnoNew", gModuleName)
         End Try
     End Function
 
@@ -308,7 +308,7 @@ Partial Public Class dIntCalc
                 GetMaxInstDateForAc = objData
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMaxInstDateForAc", gModuleName)
+            Throw LANVOVEXError(ex, "GetMaxInstDateForAc", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -322,7 +322,7 @@ Partial Public Class dIntCalc
             strSQL = strSQL & " lr.Amount <>  lr.creditamount  and  LR.PaymentDate is null  and LR.InstalmentDate <= '" & GetDateStringForSQL(dtWorkingdate, False) & "' order by InstalmentDate"
             Return OpenDataTable(strSQL, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLoanRepayForPenalForEMI", gModuleName)
+            Throw LANVOVEXError(ex, "GetLoanRepayForPenalForEMI", gModuleName)
         End Try
     End Function
 
@@ -357,7 +357,7 @@ Partial Public Class dIntCalc
             strSQLBuilder.Append(" order by a.acno")
             Return OpenDataTable(strSQLBuilder.ToString, "AccountMaster", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "gDataTableForAcMstIntAppl", gModuleName)
+            Throw LANVOVEXError(ex, "gDataTableForAcMstIntAppl", gModuleName)
         Finally
             strSQLBuilder.Length = 0
             strSQLBuilder = Nothing

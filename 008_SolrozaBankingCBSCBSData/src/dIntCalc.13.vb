@@ -2,7 +2,7 @@ Imports iCBSEnums.eInterestCalculation
 Imports iCBSEnums.deDBTypes
 Imports iCBSEnums.eGeneral
 Imports iCBSEnums.eCommonOperations
-Imports Functions.basGen
+Imports Solroza.Banking.CBS.CBSData.basGen
 Imports Functions.basAccounts
 Imports Functions.basParameters
 

@@ -61,7 +61,7 @@ Partial Public Class dIntCalc
             ' istnx is set only between BeginTransaction and Commit, so Rollback runs only on a
             ' transaction that is still pending.
             If istnx Then tnx.Rollback()
-            Throw VSTLError(ex, "TransferInterestCalcHistoryToLOG", gModuleName, True)
+            Throw LANVOVEXError(ex, "TransferInterestCalcHistoryToLOG", gModuleName, True)
         Finally
             ' This runs on every exit, including the early return and a rethrown error.
             If Not IsNothing(cn) AndAlso cn.State = ConnectionState.Open Then cn.Close()
@@ -158,7 +158,7 @@ Partial Public Class dIntCalc
             ExecuteQuery(mSql, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "IntertForIntApplAcknowledgement", gModuleName, True)
+            Throw LANVOVEXError(ex, "IntertForIntApplAcknowledgement", gModuleName, True)
         End Try
     End Function
 
@@ -194,7 +194,7 @@ Partial Public Class dIntCalc
             Return OpenDataTable(mSql, "", True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAcknowledgeIntApp", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForAcknowledgeIntApp", gModuleName, True)
         End Try
 
     End Function
@@ -221,7 +221,7 @@ Partial Public Class dIntCalc
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "AcknowledgementOfIntAppl", gModuleName, True)
+            Throw LANVOVEXError(ex, "AcknowledgementOfIntAppl", gModuleName, True)
         End Try
     End Function
 

@@ -168,7 +168,7 @@ Partial Public Class dIntCalc
             GetTrnClgDetails = mRs
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTrnClgDetails", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetTrnClgDetails", gModuleName, True)
         End Try
     End Function
 
@@ -227,7 +227,7 @@ Partial Public Class dIntCalc
             GetPendingClgDetails = mRs
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPendingClgDetails", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetPendingClgDetails", gModuleName, True)
         End Try
     End Function
 
@@ -268,7 +268,7 @@ Partial Public Class dIntCalc
             GetCrRatePatForSB = mRs
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCrRatePatForSB", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCrRatePatForSB", gModuleName, True)
         End Try
 
     End Function
@@ -289,7 +289,7 @@ Partial Public Class dIntCalc
             GetCrRatePatOnStartDt = mRs
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCrRatePatOnStartDt", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCrRatePatOnStartDt", gModuleName, True)
         End Try
 
     End Function
@@ -310,7 +310,7 @@ Partial Public Class dIntCalc
             GetCrRatePatChangeInPrd = mRs
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCrRatePatChangeInPrd", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCrRatePatChangeInPrd", gModuleName, True)
         End Try
 
     End Function
@@ -336,7 +336,7 @@ Partial Public Class dIntCalc
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDrRatePat", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetDrRatePat", gModuleName, True)
         End Try
 
     End Function
@@ -361,7 +361,7 @@ Partial Public Class dIntCalc
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAgClRatePat", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAgClRatePat", gModuleName, True)
         End Try
 
     End Function

@@ -52,7 +52,7 @@ Partial Public Class dIntCalc
             plf = plf & " and PLRNO in  " & mSql
             Return OpenDataTable(plf, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPLRPatRate", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetPLRPatRate", gModuleName, True)
         End Try
 
     End Function
@@ -72,7 +72,7 @@ Partial Public Class dIntCalc
             pnlf = pnlf & " and ratetype = " & IntRateType.PenalAmountRate
             Return OpenDataTable(pnlf, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPnlRate", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetPnlRate", gModuleName, True)
         End Try
 
     End Function
@@ -87,7 +87,7 @@ Partial Public Class dIntCalc
             pnlf = pnlf & " and ratetype = " & IntRateType.PenalIntRate
             Return OpenDataTable(pnlf, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPnlRateForInt", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetPnlRateForInt", gModuleName, True)
         End Try
 
     End Function
@@ -103,7 +103,7 @@ Partial Public Class dIntCalc
                    & " order by oldvalue "
             Return OpenDataTable(ChHistsql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetHistForAcNoFldTbl", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetHistForAcNoFldTbl", gModuleName, True)
         End Try
     End Function
 
@@ -120,7 +120,7 @@ Partial Public Class dIntCalc
                                     & " order by effectivedate desc "
             Return OpenDataTable(pChkCrIntsql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetHistForFldTblBrDate", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetHistForFldTblBrDate", gModuleName, True)
         End Try
     End Function
 
@@ -138,7 +138,7 @@ Partial Public Class dIntCalc
 
             Return OpenDataTable(mSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFLDSIQRtPat", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetFLDSIQRtPat", gModuleName, True)
         End Try
     End Function
 
@@ -174,7 +174,7 @@ Partial Public Class dIntCalc
             'Ver0.3 End*
             Return OpenDataTable(mSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "fFindInstPaid", gModuleName, True)
+            Throw LANVOVEXError(ex, "fFindInstPaid", gModuleName, True)
         End Try
     End Function
 
@@ -203,7 +203,7 @@ Partial Public Class dIntCalc
 
             Return OpenDataTable(mSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "fFindLoanPnlProduct", gModuleName, True)
+            Throw LANVOVEXError(ex, "fFindLoanPnlProduct", gModuleName, True)
         End Try
     End Function
 
@@ -217,7 +217,7 @@ Partial Public Class dIntCalc
                          & " order by instalmentdate asc"
             Return OpenDataTable(pSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLoanRepSchdAsOn", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetLoanRepSchdAsOn", gModuleName, True)
         End Try
     End Function
     'ver0.1
@@ -243,7 +243,7 @@ Partial Public Class dIntCalc
 
             Return OpenDataTable(pSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLoanRePaySchBetweenDts", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetLoanRePaySchBetweenDts", gModuleName, True)
         End Try
     End Function
 
@@ -315,7 +315,7 @@ Partial Public Class dIntCalc
 
             Return OpenDataTable(mSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "sGetRsForIntCal", gModuleName, True)
+            Throw LANVOVEXError(ex, "sGetRsForIntCal", gModuleName, True)
         End Try
     End Function
     'ver0.1
@@ -377,7 +377,7 @@ Partial Public Class dIntCalc
 
             Return OpenDataTable(mSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "sGetRsForIntCalSelectedAcTypes", gModuleName, True)
+            Throw LANVOVEXError(ex, "sGetRsForIntCalSelectedAcTypes", gModuleName, True)
         End Try
     End Function
     'ver 1.2

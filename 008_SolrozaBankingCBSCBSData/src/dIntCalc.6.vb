@@ -13,7 +13,7 @@ Partial Public Class dIntCalc
             ExecuteQuery(query, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteIntCalcData", gModuleName)
+            Throw LANVOVEXError(ex, "DeleteIntCalcData", gModuleName)
 
         End Try
     End Function
@@ -28,7 +28,7 @@ Partial Public Class dIntCalc
             ExecuteQuery(query, True)
             gUpdateCrIntApplyDetails = True
         Catch ex As Exception
-            Throw VSTLError(ex, "gUpdateCrIntApplyDetails", gModuleName)
+            Throw LANVOVEXError(ex, "gUpdateCrIntApplyDetails", gModuleName)
 
         End Try
     End Function
@@ -46,7 +46,7 @@ Partial Public Class dIntCalc
             ExecuteQuery(query, True)
             gUpdateDrIntApplyDetails = True
         Catch ex As Exception
-            Throw VSTLError(ex, "gUpdateDrIntApplyDetails", gModuleName)
+            Throw LANVOVEXError(ex, "gUpdateDrIntApplyDetails", gModuleName)
 
         End Try
     End Function
@@ -59,7 +59,7 @@ Partial Public Class dIntCalc
             ExecuteQuery(query, True)
             gUpdateAgClgIntApplyDetails = True
         Catch ex As Exception
-            Throw VSTLError(ex, "gUpdateAgClgIntApplyDetails", gModuleName)
+            Throw LANVOVEXError(ex, "gUpdateAgClgIntApplyDetails", gModuleName)
 
         End Try
     End Function
@@ -73,7 +73,7 @@ Partial Public Class dIntCalc
             ExecuteQuery(query, True)
             gUpdatePenalIntApplyDetails = True
         Catch ex As Exception
-            Throw VSTLError(ex, "gUpdatePenalIntApplyDetails", gModuleName)
+            Throw LANVOVEXError(ex, "gUpdatePenalIntApplyDetails", gModuleName)
         End Try
     End Function
 
@@ -85,7 +85,7 @@ Partial Public Class dIntCalc
             ExecuteQuery(query, True)
             gUpdateTaxOnCrIntApplyDetails = True
         Catch ex As Exception
-            Throw VSTLError(ex, "gUpdateTaxOnCrIntApplyDetails", gModuleName)
+            Throw LANVOVEXError(ex, "gUpdateTaxOnCrIntApplyDetails", gModuleName)
         End Try
     End Function
 
@@ -97,7 +97,7 @@ Partial Public Class dIntCalc
             ExecuteQuery(query, True)
             gUpdateFLDSIQIntApplyDetails = True
         Catch ex As Exception
-            Throw VSTLError(ex, "gUpdateFLDSIQIntApplyDetails", gModuleName)
+            Throw LANVOVEXError(ex, "gUpdateFLDSIQIntApplyDetails", gModuleName)
         End Try
     End Function
 
@@ -110,7 +110,7 @@ Partial Public Class dIntCalc
             ExecuteQuery(query, True)
             gUpdateTaxOnDrIntApplyDetails = True
         Catch ex As Exception
-            Throw VSTLError(ex, "gUpdateTaxOnDrIntApplyDetails", gModuleName)
+            Throw LANVOVEXError(ex, "gUpdateTaxOnDrIntApplyDetails", gModuleName)
         End Try
     End Function
 
@@ -189,7 +189,7 @@ Partial Public Class dIntCalc
             ExecuteQuery(sql.ToString, True)
             UpdateAccountMstWhileIntApply = True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateAccountMstWhileIntApply", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateAccountMstWhileIntApply", gModuleName)
         Finally
             ' The builder is emptied in Finally, so this happens on both success and failure.
             sql.Length = 0
@@ -232,7 +232,7 @@ Partial Public Class dIntCalc
             ExecuteQuery(query, True)
             gUpdateAcMstIntInd7Details = True
         Catch ex As Exception
-            Throw VSTLError(ex, "gUpdateAcMstIntInd7Details", gModuleName)
+            Throw LANVOVEXError(ex, "gUpdateAcMstIntInd7Details", gModuleName)
         End Try
     End Function
 
@@ -290,7 +290,7 @@ Partial Public Class dIntCalc
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "gDataSetForIntApplication", gModuleName)
+            Throw LANVOVEXError(ex, "gDataSetForIntApplication", gModuleName)
         End Try
     End Function
 
@@ -320,7 +320,7 @@ Partial Public Class dIntCalc
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "gDataSetForActypeAndAcTypeBrParameter", gModuleName)
+            Throw LANVOVEXError(ex, "gDataSetForActypeAndAcTypeBrParameter", gModuleName)
         End Try
     End Function
 

@@ -163,7 +163,7 @@ Partial Public Class dIntCalc
             gDataTableForAcMstIntAppl = OpenDataTable(strSQl.ToString, "AccountMaster", True)
 
         Catch Ex As Exception
-            Throw VSTLError(Ex, "gDataTableForAcMstIntAppl", gModuleName, True)
+            Throw LANVOVEXError(Ex, "gDataTableForAcMstIntAppl", gModuleName, True)
 
         Finally
             strSQl.Length = 0
@@ -212,7 +212,7 @@ Partial Public Class dIntCalc
             gDataTableForAcMstIntApplForLoan = OpenDataTable(strSQl, "AccountMaster", True)
 
         Catch Ex As Exception
-            Throw VSTLError(Ex, "gDataTableForAcMstIntAppl", gModuleName, True)
+            Throw LANVOVEXError(Ex, "gDataTableForAcMstIntAppl", gModuleName, True)
         End Try
     End Function
 
@@ -253,7 +253,7 @@ Partial Public Class dIntCalc
             ExecuteQuery(strSQL, True, 180)
             InsertIntApplDtl_FromIntApply = True
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertIntApplDtl_FromIntApply", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertIntApplDtl_FromIntApply", gModuleName, True)
 
         End Try
     End Function
@@ -330,7 +330,7 @@ Partial Public Class dIntCalc
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CalculateTDSForSB", gModuleName, True)
+            Throw LANVOVEXError(ex, "CalculateTDSForSB", gModuleName, True)
         Finally
             obj = Nothing
         End Try
@@ -365,7 +365,7 @@ Partial Public Class dIntCalc
 
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "gUpdateLoanDetailIntInd7Details", gModuleName, True)
+            Throw LANVOVEXError(ex, "gUpdateLoanDetailIntInd7Details", gModuleName, True)
         End Try
     End Function
 
@@ -409,7 +409,7 @@ Partial Public Class dIntCalc
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CreateSbIntTempTable", gModuleName, True)
+            Throw LANVOVEXError(ex, "CreateSbIntTempTable", gModuleName, True)
         End Try
     End Sub
 
@@ -427,7 +427,7 @@ Partial Public Class dIntCalc
                 Return OpenDataTable(strSql, "", True)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMonthMinMaxProdDay", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetMonthMinMaxProdDay", gModuleName, True)
         End Try
     End Function
 
@@ -448,7 +448,7 @@ Partial Public Class dIntCalc
 
             CalNewSavingInt = True
         Catch ex As Exception
-            Throw VSTLError(ex, "CalNewSavingInt", gModuleName, True)
+            Throw LANVOVEXError(ex, "CalNewSavingInt", gModuleName, True)
         End Try
     End Function
 

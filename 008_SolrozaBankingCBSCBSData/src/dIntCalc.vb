@@ -18,7 +18,7 @@ Partial Public Class dIntCalc
             Dim SqlStr As String = dbHelper.GetSelectQuery("accounts") & " where acno >= " & pStartNo & " And acno <= " & pEndNo & " and " & GetIsNullForSQL() & "(status,0)<>9 order by acno"
             Return OpenDataTable(SqlStr, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "MasterReadAc", gModuleName, True)
+            Throw LANVOVEXError(ex, "MasterReadAc", gModuleName, True)
         End Try
     End Function
     Public Function MasterReadAcMst(ByVal pStartNo As Double, ByVal pEndNo As Double) As DataTable
@@ -28,7 +28,7 @@ Partial Public Class dIntCalc
             Dim SqlStr As String = dbHelper.GetSelectQuery("accountmaster") & " where acno >= " & pStartNo & " And acno <= " & pEndNo & " order by acno"
             Return OpenDataTable(SqlStr, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "MasterReadAcMst", gModuleName, True)
+            Throw LANVOVEXError(ex, "MasterReadAcMst", gModuleName, True)
         End Try
     End Function
 
@@ -37,7 +37,7 @@ Partial Public Class dIntCalc
             Dim SqlStr As String = dbHelper.GetSelectQuery("accountType") & " where code  = " & pAcType
             Return OpenDataTable(SqlStr, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "MasterReadAcType", gModuleName, True)
+            Throw LANVOVEXError(ex, "MasterReadAcType", gModuleName, True)
         End Try
     End Function
     Public Function MasterReadAcTypeBr(ByVal pAcType As Short) As DataTable
@@ -45,7 +45,7 @@ Partial Public Class dIntCalc
             Dim SqlStr As String = dbHelper.GetSelectQuery("accountTypeBranchParameters") & " where code  = " & pAcType
             Return OpenDataTable(SqlStr, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "MasterReadAcTypeBr", gModuleName, True)
+            Throw LANVOVEXError(ex, "MasterReadAcTypeBr", gModuleName, True)
         End Try
     End Function
     Public Function MasterReadLoanDet(ByVal pAcno As Double) As DataTable
@@ -53,7 +53,7 @@ Partial Public Class dIntCalc
             Dim SqlStr As String = dbHelper.GetSelectQuery("loandetails") & " where acno = " & pAcno
             Return OpenDataTable(SqlStr, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "MasterReadLoanDet", gModuleName, True)
+            Throw LANVOVEXError(ex, "MasterReadLoanDet", gModuleName, True)
         End Try
     End Function
     Public Function MasterReadLoanRePay(ByVal pAcno As Double, Optional ByVal pFDate As Object = Nothing, Optional ByVal pTDate As Object = Nothing) As DataTable
@@ -68,7 +68,7 @@ Partial Public Class dIntCalc
             SqlStr += " Order by date"
             Return OpenDataTable(SqlStr, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "MasterReadLoanRePay", gModuleName, True)
+            Throw LANVOVEXError(ex, "MasterReadLoanRePay", gModuleName, True)
         End Try
     End Function
     Public Function MasterReadMthSum(ByVal pAcno As Double, ByVal pTrnsDate As Object) As DataTable
@@ -78,7 +78,7 @@ Partial Public Class dIntCalc
             Dim SqlStr As String = "select sum(amount) as TOTAL  from monthlytransactions where acno= " & pAcno & " and  TransactionDate >= '" & CDate(pTrnsDate).ToString(SQLDATEFORMAT(False), usCulture) & "'  and trnstatus = 0 and crdr < 4 and trntype<30"
             Return OpenDataTable(SqlStr, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "MasterReadMthSum", gModuleName, True)
+            Throw LANVOVEXError(ex, "MasterReadMthSum", gModuleName, True)
         End Try
     End Function
 
@@ -111,7 +111,7 @@ Partial Public Class dIntCalc
             End If
             Return OpenDataTable(SqlStr, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetEffRateCr", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetEffRateCr", gModuleName, True)
         Finally
             DT = Nothing
         End Try
@@ -126,7 +126,7 @@ Partial Public Class dIntCalc
             SqlStr = dbHelper.GetSelectQuery(TableName) & " where acno=" & pAcno & " And EffectiveDate>='" & CDate(pDate).ToString(SQLDATEFORMAT(False), usCulture) & "'  order by EffectiveDate "
             Return OpenDataTable(SqlStr, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetEffRateCrRange", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetEffRateCrRange", gModuleName, True)
         End Try
     End Function
 
@@ -153,7 +153,7 @@ Partial Public Class dIntCalc
                 Return Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetEffRateAgCl", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetEffRateAgCl", gModuleName, True)
         Finally
             DT = Nothing
         End Try
@@ -164,7 +164,7 @@ Partial Public Class dIntCalc
             SqlStr = dbHelper.GetSelectQuery(TableName) & " where acno=" & pAcno & " And EffectiveDate>='" & CDate(pDate).ToString(SQLDATEFORMAT(False), usCulture) & "'  and AgainstClearingRate  > 0  and AgainstClearingRate is not null  order by EffectiveDate "
             Return OpenDataTable(SqlStr, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetEffRateAgClRange", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetEffRateAgClRange", gModuleName, True)
         End Try
     End Function
     Public Function GetEffRateDr(ByVal pAcno As Double, ByRef pDate As Object) As DataTable
@@ -189,7 +189,7 @@ Partial Public Class dIntCalc
                 Return Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetEffRateDr", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetEffRateDr", gModuleName, True)
         Finally
             DT = Nothing
         End Try
@@ -200,7 +200,7 @@ Partial Public Class dIntCalc
             SqlStr = dbHelper.GetSelectQuery(TableName) & " where acno=" & pAcno & " And EffectiveDate>='" & CDate(pDate).ToString(SQLDATEFORMAT(False), usCulture) & "'  and DebitRate1  > 0  and DebitRate1 is not null  order by EffectiveDate "
             Return OpenDataTable(SqlStr, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetEffRateDrRange", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetEffRateDrRange", gModuleName, True)
         End Try
     End Function
 
@@ -224,7 +224,7 @@ Partial Public Class dIntCalc
                 Return Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetEffRatePenal", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetEffRatePenal", gModuleName, True)
         Finally
             DT = Nothing
         End Try
@@ -235,7 +235,7 @@ Partial Public Class dIntCalc
             SqlStr = dbHelper.GetSelectQuery(TableName) & " where acno=" & pAcno & " And EffectiveDate>='" & CDate(pDate).ToString(SQLDATEFORMAT(False), usCulture) & "'  and PenalRate  > 0  and PenalRate is not null  order by EffectiveDate "
             Return OpenDataTable(SqlStr, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetEffRatePenalRange", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetEffRatePenalRange", gModuleName, True)
         End Try
     End Function
 
@@ -245,14 +245,14 @@ Partial Public Class dIntCalc
             Dim SqlStr As String = dbHelper.GetSelectQuery("limitaccount") & " where acno = " & pAcno & " order by limitnumber "
             Return OpenDataTable(SqlStr, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDPLimitMst", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetDPLimitMst", gModuleName, True)
         End Try
     End Function
     Public Function GetRecordSet(ByVal SqlQuery As String) As DataTable
         Try
             Return OpenDataTable(SqlQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordSet", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordSet", gModuleName, True)
         End Try
     End Function
     Public Function GetRecordSet(ByVal pSQL As String, ByVal pTableName As String) As DataTable
@@ -262,34 +262,34 @@ Partial Public Class dIntCalc
             ReplaceIsNull(pSQL)
             Return OpenDataTable(pSQL, pTableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordSet", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordSet", gModuleName, True)
         End Try
     End Function
 
     ''' <summary>
     ''' Returns True whenever ExecuteQuery does not throw, whatever the number of rows affected. Any
-    ''' failure is raised as a VSTLError, never returned as False.
+    ''' failure is raised as a LANVOVEXError, never returned as False.
     ''' </summary>
     Public Function ExecCmd(ByVal SqlQuery As String) As Boolean
         Try
             Dim Qry As Integer = ExecuteQuery(SqlQuery, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "ExecCmd", gModuleName, True)
+            Throw LANVOVEXError(ex, "ExecCmd", gModuleName, True)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
         Try
             Return UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef rs As DataTable, ByVal pTableName As String) As Boolean
         Try
             Return UpdateDataTable(rs, pTableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     Public Function fGetHOWorkingDate() As Object

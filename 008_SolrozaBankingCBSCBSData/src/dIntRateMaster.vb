@@ -16,7 +16,7 @@ Public Class dIntRateMaster
             If IsNothing(sQuery) Then
                 ' BETWEEN includes both ends, so a rate whose starting or ending date equals
                 ' pForDate still matches. pForDate must convert with CDate, or the error is
-                ' rethrown through VSTLError.
+                ' rethrown through LANVOVEXError.
                 sSql = dbHelper.GetSelectQuery(TableName) & " where acno=" & dblAcNo & " and ratetype=" & intRtTp & " and '" & GetDateStringForSQL(CDate(pForDate)) & "' between startingdate and endingdate "
             Else
                 sSql = sQuery
@@ -24,7 +24,7 @@ Public Class dIntRateMaster
             Return OpenDataTable(sSql, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -43,7 +43,7 @@ Public Class dIntRateMaster
             Return OpenDataTable(sSql, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetChangeIntRate", gModuleName)
+            Throw LANVOVEXError(ex, "GetChangeIntRate", gModuleName)
         End Try
     End Function
 
@@ -66,7 +66,7 @@ Public Class dIntRateMaster
 
             InsertUpdateRecord = UpdateDataTable(rs)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -77,7 +77,7 @@ Public Class dIntRateMaster
             Return OpenDataTable(sSql, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 
@@ -91,7 +91,7 @@ Public Class dIntRateMaster
             sSql = dbHelper.GetSelectQuery(TableName) & " where acno=" & dblAcNo & " and ratetype=" & intRateType & " and endingdate>'" & GetDateStringForSQL(CDate(vEffectiveFrom)) & "'"
             Return OpenDataTable(sSql, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByConditional", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByConditional", gModuleName)
         End Try
     End Function
 
@@ -102,7 +102,7 @@ Public Class dIntRateMaster
             sSql = dbHelper.GetSelectQuery(TableName) & " where acno=" & dblAcNo & " and ratetype=" & intRateType & " and endingdate>'" & GetDateStringForSQL(CDate(vEffectiveFrom)) & " ' order by auto desc"
             Return OpenDataTable(sSql, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForRateChgGBL", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordForRateChgGBL", gModuleName)
         End Try
     End Function
 
@@ -117,7 +117,7 @@ Public Class dIntRateMaster
             Return OpenDataTable(sSql, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAutoNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByAutoNo", gModuleName)
         End Try
     End Function
 
@@ -143,7 +143,7 @@ Public Class dIntRateMaster
             End If
             Return OpenDataTable(sSql, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetIntRateDetailsForPartyStmt", gModuleName)
+            Throw LANVOVEXError(ex, "GetIntRateDetailsForPartyStmt", gModuleName)
         End Try
     End Function
 
@@ -155,7 +155,7 @@ Public Class dIntRateMaster
             Dim sSql = "select a.acno,a.branchcode,a.name,i.ratetype,i.startingdate,i.endingdate,i.startingdate as newstdate,i.startingdate as newenddate,i.amount1,i.amount2,i.amount3,i.amount4,i.amount5,i.rate1,i.rate2,i.rate3,i.rate4,i.rate5,i.amount1 as namt1,i.amount2 as namt2,i.amount3 as namt3,i.amount4 as namt4,i.amount5 as namt5,i.rate1 as nrate1,i.rate2 as nrate2,i.rate3 as nrate3,i.rate4 as nrate4,i.rate5 as nrate5 from accounts a,IntRateMaster i where 1=2"
             Return OpenDataTable(sSql, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBlankRsForRateChgGBL", gModuleName)
+            Throw LANVOVEXError(ex, "GetBlankRsForRateChgGBL", gModuleName)
         End Try
     End Function
 
@@ -168,7 +168,7 @@ Public Class dIntRateMaster
             sSql = dbHelper.GetSelectQuery("intratemaster") & " where ratetype = " & Prate & "  and Acno = " & pAcno
             Return OpenDataTable(sSql, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcListToActivateEBankingByCustID", gModuleName)
+            Throw LANVOVEXError(ex, "GetAcListToActivateEBankingByCustID", gModuleName)
         End Try
     End Function
     Public Function GetList(ByVal dblAcNo As Double, ByVal lngAuto As Long) As DataTable
@@ -178,7 +178,7 @@ Public Class dIntRateMaster
             Return OpenDataTable(sSql, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 
@@ -198,7 +198,7 @@ Public Class dIntRateMaster
 
             getListforInstallmentAlertchange = OpenDataTable(sSql, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "getListforInstallmentAlertchange", gModuleName)
+            Throw LANVOVEXError(ex, "getListforInstallmentAlertchange", gModuleName)
         End Try
 
     End Function
@@ -210,7 +210,7 @@ Public Class dIntRateMaster
             sSql = "insert into  loanalert (acno,alertdate,depositnumber,amount,message,customernumber) values (" & dblacno & ",'" & GetDateStringForSQL(dtalertdate) & "'," & intdepno & " ," & decamount & ",'" & Replace(strMessage, "'", "''") & "'," & lngcustno & ")"
             ExecuteByStoredProcedure(CInt(sSql))
         Catch ex As Exception
-            Throw VSTLError(ex, "getListforInstallmentAlertchange", gModuleName)
+            Throw LANVOVEXError(ex, "getListforInstallmentAlertchange", gModuleName)
         End Try
     End Function
 

@@ -21,7 +21,7 @@ Public Class dIntRatePickCategory
             Return OpenDataTable(sSql, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -29,7 +29,7 @@ Public Class dIntRatePickCategory
         Try
             InsertUpdateRecord = UpdateDataTable(rs)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -56,7 +56,7 @@ Public Class dIntRatePickCategory
 
             GetCategoryForCode = OpenDataTable(sSql, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCategoryForCode", gModuleName)
+            Throw LANVOVEXError(ex, "GetCategoryForCode", gModuleName)
         End Try
     End Function
 

@@ -19,7 +19,7 @@ Public Class dIntRatePickLmtSlab
             Return OpenDataTable(sSql, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -27,7 +27,7 @@ Public Class dIntRatePickLmtSlab
         Try
             InsertUpdateRecord = UpdateDataTable(rs)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -58,7 +58,7 @@ Public Class dIntRatePickLmtSlab
 
             GetLimitForCode = OpenDataTable(sSql, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLimitForCode", gModuleName)
+            Throw LANVOVEXError(ex, "GetLimitForCode", gModuleName)
         End Try
     End Function
 

@@ -26,7 +26,7 @@ Public Class dIntRatePickSlab
             GetRecord = OpenDataTable(sSql, TableName, True)
 
         Catch ex As Exception
-            Throw (basGen.VSTLError(ex, "GetRecord", gModuleName, True))
+            Throw (basGen.LANVOVEXError(ex, "GetRecord", gModuleName, True))
         End Try
     End Function
 
@@ -35,7 +35,7 @@ Public Class dIntRatePickSlab
             InsertUpdateRecord = UpdateDataTable(rs, True)
 
         Catch ex As Exception
-            Throw (basGen.VSTLError(ex, "InsertUpdateRecord", gModuleName, True))
+            Throw (basGen.LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True))
         End Try
     End Function
 
@@ -67,7 +67,7 @@ Public Class dIntRatePickSlab
             GetSlabForCode = OpenDataTable(sSql, TableName, True)
 
         Catch ex As Exception
-            Throw (basGen.VSTLError(ex, "GetSlabForCode", gModuleName, True))
+            Throw (basGen.LANVOVEXError(ex, "GetSlabForCode", gModuleName, True))
         End Try
     End Function
 
@@ -105,7 +105,7 @@ Public Class dIntRatePickSlab
             GetSlabForAcMaster = OpenDataTable(sSql, TableName, True)
 
         Catch ex As Exception
-            Throw (basGen.VSTLError(ex, "GetSlabForAcMaster", gModuleName, True))
+            Throw (basGen.LANVOVEXError(ex, "GetSlabForAcMaster", gModuleName, True))
         End Try
     End Function
 

@@ -21,19 +21,19 @@ Public Class dInterBankBorrowing
             Return dt
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef dt As DataTable) As Boolean
         Dim blnRetValue As Boolean = False
         Try
 
-            ' Passes on UpdateDataTable's result. Failures are rethrown through VSTLError.
+            ' Passes on UpdateDataTable's result. Failures are rethrown through LANVOVEXError.
             blnRetValue = UpdateDataTable(dt, True)
             Return blnRetValue
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 End Class

@@ -21,7 +21,7 @@ Public Class dInterBranchGLPLTransfer : Inherits DataCommon
             GetRecord = OpenDataTable(strSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -46,7 +46,7 @@ Public Class dInterBranchGLPLTransfer : Inherits DataCommon
             InsertUpdateRecord = UpdateDataTable(dt, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -69,7 +69,7 @@ Public Class dInterBranchGLPLTransfer : Inherits DataCommon
             GetListForAuthorisation = OpenDataTable(strSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthorisation", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForAuthorisation", gModuleName, True)
         End Try
     End Function
 
@@ -95,7 +95,7 @@ Public Class dInterBranchGLPLTransfer : Inherits DataCommon
             GetListForAcknowledgement = OpenDataTable(sbSQL.ToString, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAcknowledgement", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForAcknowledgement", gModuleName, True)
         End Try
     End Function
 
@@ -115,7 +115,7 @@ Public Class dInterBranchGLPLTransfer : Inherits DataCommon
             GetListForDayEndEntries = OpenDataTable(sbSQL.ToString, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForDayEndEntries", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForDayEndEntries", gModuleName, True)
         End Try
     End Function
 
@@ -280,7 +280,7 @@ Public Class dInterBranchGLPLTransfer : Inherits DataCommon
             Proc_InsertTrans_SP_InterBranchGLPLTrf = False
             ' A rollback is attempted only when a transaction was begun and not committed.
             If blnTrnFlag Then trn.Rollback()
-            Throw VSTLError(ex, "Proc_InsertTrans_SP_InterBranchGLPLTrf", gModuleName, True)
+            Throw LANVOVEXError(ex, "Proc_InsertTrans_SP_InterBranchGLPLTrf", gModuleName, True)
         Finally
             If Not IsNothing(cnSP) Then
                 If cnSP.State = ConnectionState.Open Then cnSP.Close()
@@ -518,7 +518,7 @@ Public Class dInterBranchGLPLTransfer : Inherits DataCommon
 
         Catch ex As Exception
             Proc_InsertTrans_SP_NoCommit = False
-            Throw VSTLError(ex, "Proc_InsertTrans_SP_NoCommit", gModuleName, True)
+            Throw LANVOVEXError(ex, "Proc_InsertTrans_SP_NoCommit", gModuleName, True)
         Finally
             dtTransDetails = Nothing
         End Try
@@ -781,9 +781,9 @@ Public Class dInterBranchGLPLTransfer : Inherits DataCommon
             pobjDB.dlyAuto = _vchAutoOutputValue
             Proc_InsertDailyTrans_SP = True
         Catch ex As Exception
-            ' Failures surface only as exceptions wrapped by VSTLError, which the top-level Catch
+            ' Failures surface only as exceptions wrapped by LANVOVEXError, which the top-level Catch
             ' rolls back on.
-            Throw VSTLError(ex, "Proc_InsertDailyTrans_SP", gModuleName, True)
+            Throw LANVOVEXError(ex, "Proc_InsertDailyTrans_SP", gModuleName, True)
         Finally
             cm = Nothing
 

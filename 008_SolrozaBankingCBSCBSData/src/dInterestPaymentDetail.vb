@@ -38,7 +38,7 @@ Public Class dInterestPaymentDetail
 
             Return OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
 
     End Function
@@ -71,7 +71,7 @@ Public Class dInterestPaymentDetail
             Return UpdateDataTable(rs, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -85,7 +85,7 @@ Public Class dInterestPaymentDetail
             strSQL = dbHelper.GetSelectQuery(TableName) & " where auto=" & lngAuto
             Return OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAuto", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByAuto", gModuleName, True)
         End Try
     End Function
 
@@ -101,7 +101,7 @@ Public Class dInterestPaymentDetail
                     & " and crdrind=" & intCrDr & " and " & GetIsNullForSQL() & "(status,0)<>9 order by auto"
             Return OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
 
     End Function
@@ -120,7 +120,7 @@ Public Class dInterestPaymentDetail
 
             Return OpenDataTable(strsql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByPrimaryKeys", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByPrimaryKeys", gModuleName, True)
         End Try
 
     End Function
@@ -240,7 +240,7 @@ Public Class dInterestPaymentDetail
             ' the source deposit has no matching rows.
             Return CopyDistributionDetails
         Catch ex As Exception
-            Throw VSTLError(ex, "CopyDistributionDetails", gModuleName, True)
+            Throw LANVOVEXError(ex, "CopyDistributionDetails", gModuleName, True)
         Finally
             rsOriginal = Nothing
             rs = Nothing
@@ -273,7 +273,7 @@ Public Class dInterestPaymentDetail
 
             Return OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "FetchIntMatPayAcNoPct", gModuleName, True)
+            Throw LANVOVEXError(ex, "FetchIntMatPayAcNoPct", gModuleName, True)
         End Try
     End Function
 
@@ -301,7 +301,7 @@ Public Class dInterestPaymentDetail
             Return OpenDataTable(strSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLastDepNobyAcNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetLastDepNobyAcNo", gModuleName, True)
 
         End Try
 
@@ -319,7 +319,7 @@ Public Class dInterestPaymentDetail
                      & " and " & GetIsNullForSQL() & "(indicator,0) <> 9 and " & GetIsNullForSQL() & "(IntFromLien,0) = 1"
             Return OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "FetchIntMatPayAcNoPctForLienAc", gModuleName, True)
+            Throw LANVOVEXError(ex, "FetchIntMatPayAcNoPctForLienAc", gModuleName, True)
         End Try
     End Function
 
@@ -335,7 +335,7 @@ Public Class dInterestPaymentDetail
             ExecuteQuery(strSQL, True, 180)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateStatus", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateStatus", gModuleName, True)
         End Try
 
 

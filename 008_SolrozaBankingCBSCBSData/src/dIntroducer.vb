@@ -21,7 +21,7 @@ Public Class dIntroducer
             GetRecord = OpenDataTable(sSql, TableName, True)
 
         Catch ex As Exception
-            Throw (basGen.VSTLError(ex, "GetRecord", gModuleName, True))
+            Throw (basGen.LANVOVEXError(ex, "GetRecord", gModuleName, True))
         End Try
 
     End Function
@@ -31,7 +31,7 @@ Public Class dIntroducer
             InsertUpdateRecord = UpdateDataTable(rs, True)
 
         Catch ex As Exception
-            Throw (basGen.VSTLError(ex, "InsertUpdateRecord", gModuleName, True))
+            Throw (basGen.LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True))
         End Try
 
     End Function
@@ -44,7 +44,7 @@ Public Class dIntroducer
             GetList = OpenDataTable(sSql, TableName, True)
 
         Catch ex As Exception
-            Throw (basGen.VSTLError(ex, "GetList", gModuleName, True))
+            Throw (basGen.LANVOVEXError(ex, "GetList", gModuleName, True))
         End Try
 
     End Function
@@ -65,7 +65,7 @@ Public Class dIntroducer
             RemoveContents = True
 
         Catch ex As Exception
-            Throw (basGen.VSTLError(ex, "RemoveContents", gModuleName, True))
+            Throw (basGen.LANVOVEXError(ex, "RemoveContents", gModuleName, True))
         End Try
     End Function
 

@@ -12,14 +12,14 @@ Public Class dInwClgSignVerify
         Dim sqlStr As String
         Try
             ' A row is identified by auto, transaction date and branch together. pTrnDate must
-            ' convert with CDate, or the cast error is rethrown through VSTLError.
+            ' convert with CDate, or the cast error is rethrown through LANVOVEXError.
             sqlStr = "  select BranchCode,TrnDate,Auto,Opr,VerifyTime,verifyNode,ClientIP,VerifyStatus" & _
                      "   From INWCLGSIGNVERIFY  " & _
                      "where auto = " & pAuto & " and TrnDate = '" & GetDateStringForSQL(CDate(pTrnDate), False) & "' " & _
                      " and BranchCode = " & pBrCode & " "
             rs = Me.OpenDataTable(sqlStr, TableName, True)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(exp, "GetRecord", gModuleName, True)
         Finally
         End Try
 
@@ -31,7 +31,7 @@ Public Class dInwClgSignVerify
         Try
             Status = Me.UpdateDataTable(dt, True)
         Catch exp As Exception
-            Throw VSTLError(exp, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(exp, "InsertUpdateRecord", gModuleName, True)
         Finally
         End Try
         Return Status
@@ -44,7 +44,7 @@ Public Class dInwClgSignVerify
             Dim strSelect As String = String.Format("SELECT " & dbHelper.GetFieldNames(TableName) & " FROM {0} ", TableName)
             rs = OpenDataTable(strSelect, TableName, True)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetList", gModuleName, True)
+            Throw LANVOVEXError(exp, "GetList", gModuleName, True)
         Finally
         End Try
         Return rs
@@ -85,7 +85,7 @@ Public Class dInwClgSignVerify
 
             rsResponse = Me.OpenDataTable(sqlStr, "", True)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetInwClgSign", gModuleName, True)
+            Throw LANVOVEXError(exp, "GetInwClgSign", gModuleName, True)
         Finally
         End Try
         Return rsResponse

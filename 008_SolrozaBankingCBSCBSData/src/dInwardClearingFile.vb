@@ -25,7 +25,7 @@ Public Class dInwardClearingFile
             GetRecord = OpenDataTable(sSql, TableName, True)
 
         Catch ex As Exception
-            Throw (basGen.VSTLError(ex, "GetRecord", gModuleName, True))
+            Throw (basGen.LANVOVEXError(ex, "GetRecord", gModuleName, True))
         End Try
     End Function
 
@@ -52,7 +52,7 @@ Public Class dInwardClearingFile
             InsertUpdateRecord = UpdateDataTable(rs, True)
 
         Catch ex As Exception
-            Throw (basGen.VSTLError(ex, "InsertUpdateRecord", gModuleName, True))
+            Throw (basGen.LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True))
         End Try
 
     End Function
@@ -71,7 +71,7 @@ Public Class dInwardClearingFile
             GetList = OpenDataTable(strSQL, TableName, True)
 
         Catch ex As Exception
-            basGen.VSTLError(ex, "GetList", gModuleName, True)
+            basGen.LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
 
     End Function
@@ -99,7 +99,7 @@ Public Class dInwardClearingFile
             End If
 
         Catch ex As Exception
-            basGen.VSTLError(ex, "GetList", gModuleName, True)
+            basGen.LANVOVEXError(ex, "GetList", gModuleName, True)
         Finally
             tempTable = Nothing
         End Try
@@ -117,9 +117,9 @@ Public Class dInwardClearingFile
             ExecuteQuery(strSQL, True, 180)
 
         Catch ex As Exception
-            basGen.VSTLError(ex, "UpdateStatusBankWise", gModuleName, True)
+            basGen.LANVOVEXError(ex, "UpdateStatusBankWise", gModuleName, True)
         End Try
-        ' Errors are passed to VSTLError and not rethrown, so this returns True on every path. The
+        ' Errors are passed to LANVOVEXError and not rethrown, so this returns True on every path. The
         ' same holds for the two branch-wise updates below.
         Return True
 
@@ -136,7 +136,7 @@ Public Class dInwardClearingFile
             ExecuteQuery(strSQL, True, 180)
 
         Catch ex As Exception
-            basGen.VSTLError(ex, "UpdateStatusBranchWise", gModuleName, True)
+            basGen.LANVOVEXError(ex, "UpdateStatusBranchWise", gModuleName, True)
         End Try
         Return True
 
@@ -154,7 +154,7 @@ Public Class dInwardClearingFile
             ExecuteQuery(strSQL, True, 180)
 
         Catch ex As Exception
-            basGen.VSTLError(ex, "UpdateStatusBranchWiseDataGeneration", gModuleName, True)
+            basGen.LANVOVEXError(ex, "UpdateStatusBranchWiseDataGeneration", gModuleName, True)
         End Try
         Return True
 
@@ -172,7 +172,7 @@ Public Class dInwardClearingFile
             strSQL = strSQL & " Where ClgHouseID = " & lngClgId & " AND " & GetIsNullForSQL() & "(Status,0)=3 and ClgBankCityCd = " & CityCode & " and OWNBankCd=" & SelfBankClg & " and OWNBrCd=" & SelfBrClg & " and FLCHQNO=" & ChequeNo
             GetRecordForChequeNo = OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
-            basGen.VSTLError(ex, "GetRecordForChequeNo", gModuleName, True)
+            basGen.LANVOVEXError(ex, "GetRecordForChequeNo", gModuleName, True)
         End Try
     End Function
 
@@ -194,7 +194,7 @@ Public Class dInwardClearingFile
             UpdateAcNo = True
 
         Catch ex As Exception
-            Throw (basGen.VSTLError(ex, "UpdateAcNo", gModuleName, True))
+            Throw (basGen.LANVOVEXError(ex, "UpdateAcNo", gModuleName, True))
         End Try
     End Function
 
@@ -215,7 +215,7 @@ Public Class dInwardClearingFile
 
             GetPendingChqList = OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
-            basGen.VSTLError(ex, "GetPendingChqList", gModuleName, True)
+            basGen.LANVOVEXError(ex, "GetPendingChqList", gModuleName, True)
         End Try
 
     End Function
@@ -230,7 +230,7 @@ Public Class dInwardClearingFile
             GetSubMemberList = OpenDataTable(strSQL, "SubMemberBanks", True)
 
         Catch ex As Exception
-            basGen.VSTLError(ex, "GetSubMemberList", gModuleName, True)
+            basGen.LANVOVEXError(ex, "GetSubMemberList", gModuleName, True)
         End Try
 
     End Function
@@ -264,7 +264,7 @@ Public Class dInwardClearingFile
 
             Return (OpenDataTable(strSQL.ToString, "InwardClearingFileSubMember", True))
         Catch ex As Exception
-            basGen.VSTLError(ex, "GetSubMemberFileData", gModuleName, True)
+            basGen.LANVOVEXError(ex, "GetSubMemberFileData", gModuleName, True)
         Finally
             If Not strSQL Is Nothing Then
                 strSQL.Length = 0
@@ -291,7 +291,7 @@ Public Class dInwardClearingFile
             InsertUpdateRecordForSubMember = UpdateDataTable(rs, True)
 
         Catch ex As Exception
-            Throw (basGen.VSTLError(ex, "InsertUpdateRecordForSubMember", gModuleName, True))
+            Throw (basGen.LANVOVEXError(ex, "InsertUpdateRecordForSubMember", gModuleName, True))
         End Try
 
     End Function
@@ -313,7 +313,7 @@ Public Class dInwardClearingFile
             End If
             Return (OpenDataTable(strSQL.ToString, "InwardClearingFileSubMember", True))
         Catch ex As Exception
-            basGen.VSTLError(ex, "GetSubMemberFileDataForFileGenerate", gModuleName, True)
+            basGen.LANVOVEXError(ex, "GetSubMemberFileDataForFileGenerate", gModuleName, True)
         Finally
             If Not strSQL Is Nothing Then
                 strSQL.Length = 0
@@ -357,7 +357,7 @@ Public Class dInwardClearingFile
             End If
             GetECSSubMemberFileDetails = OpenDataTable(strSQL, "ECSRBIFileDtlSubMember", True)
         Catch ex As Exception
-            basGen.VSTLError(ex, "GetECSSubMemberFileDetails", gModuleName, True)
+            basGen.LANVOVEXError(ex, "GetECSSubMemberFileDetails", gModuleName, True)
         End Try
 
     End Function
@@ -380,7 +380,7 @@ Public Class dInwardClearingFile
             InsertUpdateRecordForECSSubMemberFile = UpdateDataTable(rs, True)
 
         Catch ex As Exception
-            Throw (basGen.VSTLError(ex, "InsertUpdateRecordForECSSubMemberFile", gModuleName, True))
+            Throw (basGen.LANVOVEXError(ex, "InsertUpdateRecordForECSSubMemberFile", gModuleName, True))
         End Try
 
     End Function
@@ -404,7 +404,7 @@ Public Class dInwardClearingFile
             InsertUpdateRecordForSubMemberBanks = UpdateDataTable(rs, True)
 
         Catch ex As Exception
-            Throw (basGen.VSTLError(ex, "InsertUpdateRecordForSubMemberBanks", gModuleName, True))
+            Throw (basGen.LANVOVEXError(ex, "InsertUpdateRecordForSubMemberBanks", gModuleName, True))
         End Try
 
     End Function
@@ -423,7 +423,7 @@ Public Class dInwardClearingFile
             GetListForInwardClearingFileListforServiceBranch = OpenDataTable(strSql, "", True)
 
         Catch ex As Exception
-            Throw (Solroza.Banking.CBS.basGen.VSTLError(ex, "GetListForInwardClearingFileListforServiceBranch", gModuleName, True))
+            Throw (basGen.LANVOVEXError(ex, "GetListForInwardClearingFileListforServiceBranch", gModuleName, True))
         End Try
 
     End Function
@@ -449,7 +449,7 @@ Public Class dInwardClearingFile
             GetListForRecByBranchFromServiceBranch = OpenDataTable(strSQL, "", True)
 
         Catch ex As Exception
-            Throw (Solroza.Banking.CBS.basGen.VSTLError(ex, "GetListForRecByBranchFromServiceBranch", gModuleName, True))
+            Throw (basGen.LANVOVEXError(ex, "GetListForRecByBranchFromServiceBranch", gModuleName, True))
         End Try
 
     End Function

@@ -21,7 +21,7 @@ Public Class dInwardClgDataForBranch
             End If
             rs = OpenDataTable(strSQLQuery, TableName, True)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(exp, "GetRecord", gModuleName, True)
         End Try
         GetRecord = rs
     End Function
@@ -42,7 +42,7 @@ Public Class dInwardClgDataForBranch
             Next
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch exp As Exception
-            Throw VSTLError(exp, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(exp, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 

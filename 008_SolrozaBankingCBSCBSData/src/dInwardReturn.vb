@@ -27,7 +27,7 @@ Public Class dInwardReturn
             End If
             rs = OpenDataTable(strSQLQuery, TableName, True)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(exp, "GetRecord", gModuleName, True)
         End Try
         GetRecord = rs
     End Function
@@ -47,7 +47,7 @@ Public Class dInwardReturn
             Next
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch exp As Exception
-            Throw VSTLError(exp, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(exp, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -90,7 +90,7 @@ Public Class dInwardReturn
                             "' and " & GetIsNullForSQL() & "(status,0)<>9 and " & GetIsNullForSQL() & "(mergestatus,0)=0"
             rs = OpenDataTable(strSQLQuery, TableName, True)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetListToMergeInToOwdClg", gModuleName, True)
+            Throw LANVOVEXError(exp, "GetListToMergeInToOwdClg", gModuleName, True)
         Finally
             objBranchMaster = Nothing
             objCities = Nothing
@@ -124,7 +124,7 @@ Public Class dInwardReturn
                 End If
             End If
         Catch exp As Exception
-            Throw VSTLError(exp, "NoofTimesChequeReturned", gModuleName, True)
+            Throw LANVOVEXError(exp, "NoofTimesChequeReturned", gModuleName, True)
         Finally
             rs = Nothing
         End Try
@@ -166,7 +166,7 @@ Public Class dInwardReturn
             sqlStr = sqlStr & " ORDER BY a.TrnDate "
             rs = OpenDataTable(sqlStr, "InwardOutwardreturn", True)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetListForView", gModuleName, True)
+            Throw LANVOVEXError(exp, "GetListForView", gModuleName, True)
         Finally
         End Try
         Return rs
@@ -216,7 +216,7 @@ Public Class dInwardReturn
                "' AND a.BranchCode=" & pBranchCode
             rs = OpenDataTable(sqlStr, "InwardOutwardreturn", True)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecordForDisplay", gModuleName, True)
+            Throw LANVOVEXError(exp, "GetRecordForDisplay", gModuleName, True)
         Finally
         End Try
         Return rs

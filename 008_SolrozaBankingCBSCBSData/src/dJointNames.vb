@@ -22,7 +22,7 @@ Public Class dJointNames
             End If
             Return OpenDataTable(sSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     ' Update/Insert record into Table 'JointNames'
@@ -43,7 +43,7 @@ Public Class dJointNames
             Next
             Return UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     ' Gets Recordset with fields name,auto,BranchCode,acno,BirthDate,CustNo,status,DepositNumber from JointNames table
@@ -59,7 +59,7 @@ Public Class dJointNames
             rs = OpenDataTable(strSQL, TableName, True)
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
     ' Get Valid Joint Names
@@ -76,7 +76,7 @@ Public Class dJointNames
             rs = OpenDataTable(strQuery, TableName, True)
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetValidJointList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetValidJointList", gModuleName, True)
         End Try
     End Function
     ' Delete the Joint Names from JointNames Table
@@ -89,7 +89,7 @@ Public Class dJointNames
             ExecuteQuery(strSQL, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveContents", gModuleName, True)
+            Throw LANVOVEXError(ex, "RemoveContents", gModuleName, True)
         End Try
     End Function
 
@@ -100,7 +100,7 @@ Public Class dJointNames
             ExecuteQuery(strSQL, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "DeleteRecord", gModuleName, True)
         End Try
     End Function
 
@@ -112,7 +112,7 @@ Public Class dJointNames
             strSQL = "select a.acno,a.name,a.status,a.openingdate from accounts a,JointNames j where j.custno = " & lngCustID & " and j.Acno = a.acno"
             Return OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListOfAcByCustNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListOfAcByCustNo", gModuleName, True)
         End Try
     End Function
     ' Get the list of joint names for cheque book printing
@@ -124,7 +124,7 @@ Public Class dJointNames
             rs = OpenDataTable(strQuery, TableName, True)
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForChqBkPrint", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForChqBkPrint", gModuleName, True)
         End Try
     End Function
 
@@ -142,7 +142,7 @@ Public Class dJointNames
                 rs = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextJointAuto", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNextJointAuto", gModuleName, True)
         End Try
     End Function
 
@@ -157,7 +157,7 @@ Public Class dJointNames
             rs = OpenDataTable(strQuery, TableName, True)
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetValidJointDetails", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetValidJointDetails", gModuleName, True)
         End Try
     End Function
 
@@ -170,7 +170,7 @@ Public Class dJointNames
             rs = OpenDataTable(strSQL, TableName, True)
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListName", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListName", gModuleName, True)
         End Try
     End Function
     Public Function GetListForPartyStatement(ByVal pFromAc As Double, ByVal pToAc As Double, Optional ByVal mShowSecondDate As Boolean = False, Optional ByVal mIsByFreq As Boolean = False) As DataTable
@@ -195,7 +195,7 @@ Public Class dJointNames
             rs = OpenDataTable(strSql, TableName, True)
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForPartyStatement", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForPartyStatement", gModuleName, True)
         End Try
     End Function
     Public Function GetListForPartyStatementCustomerCodeWise(ByVal pFCustcode As Double, ByVal pToCustCode As Double, Optional ByVal mShowSecondDate As Boolean = False) As DataTable
@@ -213,7 +213,7 @@ Public Class dJointNames
             rs = OpenDataTable(strSql, TableName, True)
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForPartyStatement", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForPartyStatement", gModuleName, True)
         End Try
     End Function
     Public Function UpdateJointNames(ByVal lngCstId As Integer, ByVal sName As String) As Boolean
@@ -226,7 +226,7 @@ Public Class dJointNames
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateJointNames", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateJointNames", gModuleName, True)
         End Try
     End Function
     Public Function GetListOfAllFieldsForAccount(ByVal pAcNo As Long) As DataTable
@@ -238,7 +238,7 @@ Public Class dJointNames
             rs = OpenDataTable(strSQL, TableName, True)
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListAllFields", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListAllFields", gModuleName, True)
         End Try
     End Function
 End Class

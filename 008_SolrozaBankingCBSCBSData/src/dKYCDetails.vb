@@ -19,7 +19,7 @@ Public Class dKYCDetails
             End If
             Return OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -30,7 +30,7 @@ Public Class dKYCDetails
             blnRetVal = UpdateDataTable(dt, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
         Return blnRetVal
     End Function
@@ -54,7 +54,7 @@ Public Class dKYCDetails
             lngRetVal = intCustID - 1
             lngLastCode = lngRetVal
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextCustomerNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNextCustomerNo", gModuleName, True)
         End Try
         Return lngLastCode
     End Function
@@ -70,7 +70,7 @@ Public Class dKYCDetails
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "CustIDExists", gModuleName, True)
+            Throw LANVOVEXError(ex, "CustIDExists", gModuleName, True)
         End Try
     End Function
 End Class

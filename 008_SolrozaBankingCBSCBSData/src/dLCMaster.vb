@@ -58,7 +58,7 @@ Public Class dLCMaster
             Return OpenDataTable(sQuery, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -66,7 +66,7 @@ Public Class dLCMaster
         Try
             Return UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -79,7 +79,7 @@ Public Class dLCMaster
             strSql = "Select " & GetIsNullForSQL() & "(max(LcNo),0) +1 as LcNo from LCMaster"
             Return ExecuteScalar(strSql, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GexMaxLCNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GexMaxLCNo", gModuleName, True)
         End Try
     End Function
 
@@ -117,7 +117,7 @@ Public Class dLCMaster
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcAlpha_Name_Currency_WithBalance", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAcAlpha_Name_Currency_WithBalance", gModuleName, True)
         Finally
             dt = Nothing
         End Try
@@ -140,7 +140,7 @@ Public Class dLCMaster
             ' A non-numeric result gives 0.
             lngAmendNo = IIf(Not IsNumeric(ExecuteScalar(pStrSql, True)), 0, ExecuteScalar(pStrSql, True))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAmendNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAmendNo", gModuleName, True)
         End Try
 
         Return lngAmendNo
@@ -156,7 +156,7 @@ Public Class dLCMaster
             Return OpenDataTable(sSql, AmendTableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAmendTable", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAmendTable", gModuleName, True)
         End Try
     End Function
 
@@ -183,7 +183,7 @@ Public Class dLCMaster
             Return OpenDataTable(strSql, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthoriseRecordList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUnAuthoriseRecordList", gModuleName, True)
         End Try
     End Function
 
@@ -221,7 +221,7 @@ Public Class dLCMaster
             Return OpenDataTable(strSql, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthoriseRecordList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUnAuthoriseRecordList", gModuleName, True)
         End Try
     End Function
 
@@ -249,7 +249,7 @@ Public Class dLCMaster
             Return OpenDataTable(strSql, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLcOtherTable", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetLcOtherTable", gModuleName, True)
         End Try
     End Function
 
@@ -411,7 +411,7 @@ LBL_COMMIT:
                 Return True
             Catch ex As Exception
                 trans.Rollback()
-                Throw VSTLError(ex, "PassRecord", gModuleName, True)
+                Throw LANVOVEXError(ex, "PassRecord", gModuleName, True)
             End Try
         Finally
             ' The connection closes on every exit, after commit, rollback or exception.
@@ -461,7 +461,7 @@ LBL_COMMIT:
             ExecuteQuery(strSql, True, 180)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RejectRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "RejectRecord", gModuleName, True)
 
         End Try
 
@@ -476,7 +476,7 @@ LBL_COMMIT:
             UpdateDataTable(dtTable, False, pConnObj, pTransObj)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateLcMasterTable", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateLcMasterTable", gModuleName, True)
         End Try
     End Function
 
@@ -507,7 +507,7 @@ LBL_COMMIT:
             Return OpenDataTable(strSql, "", True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLcControl", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetLcControl", gModuleName, True)
         End Try
     End Function
 
@@ -671,7 +671,7 @@ cmdRollback:
             End If
         Catch ex As Exception
             trans.Rollback()
-            Throw VSTLError(ex, "PassRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "PassRecord", gModuleName, True)
         Finally
             cn.Close()
             objDepositMaster = Nothing
@@ -792,7 +792,7 @@ cmdRollback:
             ' 80000) = 320000. A result below zero means the request does not fit.
             Return lngLimit - (lngAmt + lngAuthoAmt - lngAmend + pAmount)
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckLCLimit", "DataCommon", True)
+            Throw LANVOVEXError(ex, "CheckLCLimit", "DataCommon", True)
         Finally
             objLimit = Nothing
         End Try
@@ -844,7 +844,7 @@ cmdRollback:
             Return objLimit.UpdateLCLimit(pLimitAcNo, pLimitNo, pAmount)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateCBSLimit", "DataCommon", True)
+            Throw LANVOVEXError(ex, "UpdateCBSLimit", "DataCommon", True)
         Finally
             objLimit = Nothing
         End Try
@@ -877,7 +877,7 @@ cmdRollback:
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextFDAcNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNextFDAcNo", gModuleName, True)
         End Try
         Return pNextFdAcno
     End Function

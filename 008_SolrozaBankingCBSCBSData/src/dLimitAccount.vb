@@ -30,7 +30,7 @@ Public Class dLimitAccount
 			End If
 			GetRecord = OpenDataTable(strSQL, TableName, True)
 		Catch oExcept As Exception
-			Throw VSTLError(oExcept, "GetRecord", gModuleName, True)
+			Throw LANVOVEXError(oExcept, "GetRecord", gModuleName, True)
 		End Try
 
 	End Function
@@ -56,7 +56,7 @@ Public Class dLimitAccount
 			Next
 			Return UpdateDataTable(rs, True)
 		Catch excep As Exception
-			Throw VSTLError(excep, "InsertUpdateRecord", gModuleName, True)
+			Throw LANVOVEXError(excep, "InsertUpdateRecord", gModuleName, True)
 		End Try
 	End Function
 
@@ -69,7 +69,7 @@ Public Class dLimitAccount
 				GetNextLimitNo = IIf(IsDBNull(objM.Rows(0)(0)), 1, objM.Rows(0)(0))
 			End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetNextLimitNo", gModuleName, True)
+			Throw LANVOVEXError(ex, "GetNextLimitNo", gModuleName, True)
 		End Try
 	End Function
 
@@ -100,7 +100,7 @@ Public Class dLimitAccount
 			End If
 			GetDistSecurityLstForChgReg = OpenDataTable(strSQL, TableName, True)
 		Catch excep As Exception
-			Throw VSTLError(excep, "GetDistSecurityLstForChgReg", gModuleName, True)
+			Throw LANVOVEXError(excep, "GetDistSecurityLstForChgReg", gModuleName, True)
 		End Try
 	End Function
 
@@ -134,7 +134,7 @@ Public Class dLimitAccount
 
 EmptyDT:        objDT = Nothing
 		Catch ex As Exception
-			Throw VSTLError(ex, "checkLimitSec_Nature", gModuleName, True)
+			Throw LANVOVEXError(ex, "checkLimitSec_Nature", gModuleName, True)
 		End Try
 
 	End Function
@@ -181,7 +181,7 @@ EmptyDT:        objDT = Nothing
 		Catch oExcept As Exception
 			crtnLimit = 0
 			crtnDPower = 0
-			Throw VSTLError(oExcept, "GetOnlyLimitForRateChgGBL", gModuleName, True)
+			Throw LANVOVEXError(oExcept, "GetOnlyLimitForRateChgGBL", gModuleName, True)
 		End Try
 
 	End Function
@@ -359,7 +359,7 @@ EmptyDT:        objDT = Nothing
 			GetLimitDetailsList = sRtn
 
 		Catch oExcept As Exception
-			Throw VSTLError(oExcept, "GetLimitDetailsList", gModuleName, True)
+			Throw LANVOVEXError(oExcept, "GetLimitDetailsList", gModuleName, True)
 		End Try
 	End Function
 
@@ -420,7 +420,7 @@ EmptyDT:        objDT = Nothing
 			End If
 			GetList = OpenDataTable(strSQL, TableName, True)
 		Catch oExcept As Exception
-			Throw VSTLError(oExcept, "GetList", gModuleName, True)
+			Throw LANVOVEXError(oExcept, "GetList", gModuleName, True)
 		End Try
 	End Function
 
@@ -448,7 +448,7 @@ EmptyDT:        objDT = Nothing
 						pdblAcNo & " and l.authorised=0 " & sCondition & " and " & GetIsNullForSQL() & "(l.status,0)<>9 and l.authorised=0 order by l.limitnumber"
 			GetRsForAcClosing = OpenDataTable(sSQL, TableName, True)
 		Catch oExcept As Exception
-			Throw VSTLError(oExcept, "GetRsForAcClosing", gModuleName, True)
+			Throw LANVOVEXError(oExcept, "GetRsForAcClosing", gModuleName, True)
 		End Try
 	End Function
 
@@ -482,7 +482,7 @@ EmptyDT:        objDT = Nothing
 			End If
 			objT = Nothing
 		Catch excep As Exception
-			Throw VSTLError(excep, "GetUnAuthorisedListForDayEnd", gModuleName, True)
+			Throw LANVOVEXError(excep, "GetUnAuthorisedListForDayEnd", gModuleName, True)
 		End Try
 	End Function
 
@@ -559,7 +559,7 @@ EmptyDT:        objDT = Nothing
 			End If
 			GetListForQuery = OpenDataTable(strFromClause, TableName, True)
 		Catch excep As Exception
-			Throw VSTLError(excep, "GetListForQuery", gModuleName, True)
+			Throw LANVOVEXError(excep, "GetListForQuery", gModuleName, True)
 		End Try
 	End Function
 
@@ -591,7 +591,7 @@ EmptyDT:        objDT = Nothing
 			End If
 			GetListForInspectionTrn = OpenDataTable(strSQL, TableName, True)
 		Catch oExcept As Exception
-			Throw VSTLError(oExcept, "GetListForInspectionTrn", gModuleName, True)
+			Throw LANVOVEXError(oExcept, "GetListForInspectionTrn", gModuleName, True)
 		End Try
 
 	End Function
@@ -618,7 +618,7 @@ EmptyDT:        objDT = Nothing
 			Returncount = ExecuteQuery(strQuery, True, 180)
 			UpdateSecurityDataStatus = True
 		Catch excep As Exception
-			Throw VSTLError(excep, "UpdateSecurityDataStatus", gModuleName, True)
+			Throw LANVOVEXError(excep, "UpdateSecurityDataStatus", gModuleName, True)
 		End Try
 	End Function
 
@@ -640,7 +640,7 @@ EmptyDT:        objDT = Nothing
 
 			UpdateInsurance_SlabStatus = True
 		Catch excep As Exception
-			Throw VSTLError(excep, "UpdateInsurance_SlabStatus", gModuleName, True)
+			Throw LANVOVEXError(excep, "UpdateInsurance_SlabStatus", gModuleName, True)
 		End Try
 	End Function
 
@@ -719,7 +719,7 @@ EmptyDT:        objDT = Nothing
 			End If
 			GetListForPartyStatement = OpenDataTable(strSubQuery, TableName, True)
 		Catch excep As Exception
-			Throw VSTLError(excep, "GetListForPartyStatement", gModuleName, True)
+			Throw LANVOVEXError(excep, "GetListForPartyStatement", gModuleName, True)
 		End Try
 	End Function
 
@@ -738,7 +738,7 @@ EmptyDT:        objDT = Nothing
 			End If
 			GetListToUpdateSecChgReg = OpenDataTable(sSQL, TableName, True)
 		Catch excep As Exception
-			Throw VSTLError(excep, "GetListToUpdateSecChgReg", gModuleName, True)
+			Throw LANVOVEXError(excep, "GetListToUpdateSecChgReg", gModuleName, True)
 		End Try
 	End Function
 
@@ -764,7 +764,7 @@ EmptyDT:        objDT = Nothing
 				Return objL.Rows(0)("dp")
 			End If
 		Catch excep As Exception
-			Throw VSTLError(excep, "GetListToUpdateSecChgReg", gModuleName, True)
+			Throw LANVOVEXError(excep, "GetListToUpdateSecChgReg", gModuleName, True)
 		End Try
 	End Function
 
@@ -778,7 +778,7 @@ EmptyDT:        objDT = Nothing
 					" where l.acno=" & pAcno & " and " & GetIsNullForSQL() & "(l.status,0)<>9  order by l.limitnumber"
 			GetLimit_DPInfoForIntCal = OpenDataTable(sQuery, "LimitInfo", True)
 		Catch excep As Exception
-			Throw VSTLError(excep, "GetLimit_DPInfoForIntCal", gModuleName, True)
+			Throw LANVOVEXError(excep, "GetLimit_DPInfoForIntCal", gModuleName, True)
 		End Try
 	End Function
 
@@ -849,7 +849,7 @@ EmptyDT:        objDT = Nothing
 			End If
 			GetListForPartyStatementWithSac = OpenDataTable(strSubQuery, TableName, True)
 		Catch excep As Exception
-			Throw VSTLError(excep, "GetListForPartyStatementWithSac", gModuleName, True)
+			Throw LANVOVEXError(excep, "GetListForPartyStatementWithSac", gModuleName, True)
 		End Try
 	End Function
 
@@ -911,7 +911,7 @@ EmptyDT:        objDT = Nothing
 				getAcTotalLimit = oResult
 			End If
 		Catch excep As Exception
-			Throw VSTLError(excep, "getAcTotalLimit", gModuleName, True)
+			Throw LANVOVEXError(excep, "getAcTotalLimit", gModuleName, True)
 		Finally
 			objDP = Nothing
 			oResult = Nothing
@@ -950,7 +950,7 @@ EmptyDT:        objDT = Nothing
 				GetLastTODdate = Nothing
 			End If
 		Catch excep As Exception
-			Throw VSTLError(excep, "GetLastTODdate", gModuleName, True)
+			Throw LANVOVEXError(excep, "GetLastTODdate", gModuleName, True)
 		Finally
 
 			objTOD = Nothing
@@ -985,7 +985,7 @@ EmptyDT:        objDT = Nothing
 			GetLastTODRecord = objTOD
 
 		Catch excep As Exception
-			Throw VSTLError(excep, "GetLastTODRecord", gModuleName, True)
+			Throw LANVOVEXError(excep, "GetLastTODRecord", gModuleName, True)
 		Finally
 
 		End Try
@@ -1011,7 +1011,7 @@ EmptyDT:        objDT = Nothing
 			End If
 
 		Catch excep As Exception
-			Throw VSTLError(excep, "GetLimitAmount", gModuleName, True)
+			Throw LANVOVEXError(excep, "GetLimitAmount", gModuleName, True)
 		Finally
 			oResult = Nothing
 		End Try
@@ -1038,7 +1038,7 @@ EmptyDT:        objDT = Nothing
 			End If
 
 		Catch excep As Exception
-			Throw VSTLError(excep, "GetSecuritycodefromLimit", gModuleName, True)
+			Throw LANVOVEXError(excep, "GetSecuritycodefromLimit", gModuleName, True)
 		Finally
 			oResult = Nothing
 		End Try
@@ -1051,7 +1051,7 @@ EmptyDT:        objDT = Nothing
 		Try
 			Return OpenDataTable("select distinct resolutionno from limitaccount where " & GetIsNullForSQL() & "(resolutionno,'') <> '' and " & GetIsNullForSQL() & "(Status,0) <> 9 order by resolutionno", "", True)
 		Catch excep As Exception
-			Throw VSTLError(excep, "GetResoutionNoList", gModuleName, True)
+			Throw LANVOVEXError(excep, "GetResoutionNoList", gModuleName, True)
 		End Try
 	End Function
 
@@ -1063,7 +1063,7 @@ EmptyDT:        objDT = Nothing
 		Try
 			Return OpenDataTable("select a.acno ,a.name,l.limitnumber,l.stockvalue,0 as depriciation,0 as newsecvalue,l.LastDepriciationDate  from accounts a inner join  limitaccount l on a.acno =l.acno where a.actype=" & intActype & " and  a.status <> 9 and l.status <> 9  and a.branchcode =" & intBranchcode & " and a.acno between " & dblFromacno & " and " & dblToAcno & "  order by a.acno ,limitnumber", "", True)
 		Catch excep As Exception
-			Throw VSTLError(excep, "GetResoutionNoList", gModuleName, True)
+			Throw LANVOVEXError(excep, "GetResoutionNoList", gModuleName, True)
 		End Try
 	End Function
 
@@ -1080,7 +1080,7 @@ EmptyDT:        objDT = Nothing
 				Return False
 			End If
 		Catch excep As Exception
-			Throw VSTLError(excep, "GetRecord", gModuleName, True)
+			Throw LANVOVEXError(excep, "GetRecord", gModuleName, True)
 		Finally
 			objT = Nothing
 		End Try
@@ -1206,7 +1206,7 @@ EmptyDT:        objDT = Nothing
 			End If
 
 		Catch excep As Exception
-			Throw VSTLError(excep, "CheckSecureUnSecureAndCustomerShareLimit", gModuleName, True)
+			Throw LANVOVEXError(excep, "CheckSecureUnSecureAndCustomerShareLimit", gModuleName, True)
 		End Try
 
 	End Function
@@ -1266,7 +1266,7 @@ EmptyDT:        objDT = Nothing
 				getCustomerTotalLimit = oResult
 			End If
 		Catch excep As Exception
-			Throw VSTLError(excep, "getCustomerTotalLimit", gModuleName, True)
+			Throw LANVOVEXError(excep, "getCustomerTotalLimit", gModuleName, True)
 		Finally
 			objDP = Nothing
 			oResult = Nothing
@@ -1282,7 +1282,7 @@ EmptyDT:        objDT = Nothing
 		Try
 			Return ExecuteScalar("select min(valueD) from SecurityData where Acno=" & acNo & " and securitybasecode=6 and fieldnumber=6 and (status<>9 or status is null)", True)
 		Catch excep As Exception
-			Throw VSTLError(excep, "GetMinMaturityDate", gModuleName, True)
+			Throw LANVOVEXError(excep, "GetMinMaturityDate", gModuleName, True)
 		End Try
 	End Function
 
@@ -1299,7 +1299,7 @@ EmptyDT:        objDT = Nothing
 				GETMaxDepRate = obj
 			End If
 		Catch excep As Exception
-			Throw VSTLError(excep, "GETMaxDepRate", gModuleName, True)
+			Throw LANVOVEXError(excep, "GETMaxDepRate", gModuleName, True)
 		End Try
 	End Function
 
@@ -1313,7 +1313,7 @@ EmptyDT:        objDT = Nothing
 			ExecuteQuery(strsql, True, 180)
 
 		Catch excep As Exception
-			Throw VSTLError(excep, "updateDepriciationAmtinStockValue", gModuleName, True)
+			Throw LANVOVEXError(excep, "updateDepriciationAmtinStockValue", gModuleName, True)
 		End Try
 	End Function
 
@@ -1402,7 +1402,7 @@ EmptyDT:        objDT = Nothing
 				Return False
 			End If
 		Catch excep As Exception
-			Throw VSTLError(excep, "IsTermDepositBaseCode", gModuleName, True)
+			Throw LANVOVEXError(excep, "IsTermDepositBaseCode", gModuleName, True)
 		End Try
 	End Function
 
@@ -1450,7 +1450,7 @@ EmptyDT:        objDT = Nothing
 			UpdateLoanDetandScheduleForGoldPlus = True
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "UpdateLoanDetandScheduleForGoldPlus", gModuleName, True)
+			Throw LANVOVEXError(ex, "UpdateLoanDetandScheduleForGoldPlus", gModuleName, True)
 		End Try
 	End Function
 
@@ -1470,7 +1470,7 @@ EmptyDT:        objDT = Nothing
 			Returncount = ExecuteQuery(strQuery, True, 180)
 			UpdateInsuranceAuthorised = True
 		Catch excep As Exception
-			Throw VSTLError(excep, "UpdateInsuranceAuthorised", gModuleName, True)
+			Throw LANVOVEXError(excep, "UpdateInsuranceAuthorised", gModuleName, True)
 		End Try
 	End Function
 End Class

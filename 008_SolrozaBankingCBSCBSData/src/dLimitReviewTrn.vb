@@ -22,7 +22,7 @@ Public Class dLimitReviewTrn
             End If
             Return OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
-            VSTLError(ex, "GetRecord", gModuleName, True)
+            LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef rs As System.Data.DataTable) As Boolean
@@ -44,7 +44,7 @@ Public Class dLimitReviewTrn
             Return UpdateDataTable(rs, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
 
     End Function
@@ -76,7 +76,7 @@ Public Class dLimitReviewTrn
             End If
             Return OpenDataTable(strsql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetReviewTrn", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetReviewTrn", gModuleName, True)
         End Try
 
     End Function

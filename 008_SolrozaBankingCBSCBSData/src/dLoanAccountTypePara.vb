@@ -29,7 +29,7 @@ Public Class dLoanAccountTypePara
             End If
             Return OpenDataTable(strSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -37,7 +37,7 @@ Public Class dLoanAccountTypePara
         Try
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
 
         End Try
 
@@ -67,7 +67,7 @@ Public Class dLoanAccountTypePara
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCurrencyCode", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCurrencyCode", gModuleName, True)
         End Try
 
     End Function
@@ -91,7 +91,7 @@ Public Class dLoanAccountTypePara
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsOnlyForMarried", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsOnlyForMarried", gModuleName, True)
         Finally
             objMaxAcno = Nothing
         End Try
@@ -121,7 +121,7 @@ Public Class dLoanAccountTypePara
                 Return objMaxAcno
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetJointMemberLimit", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetJointMemberLimit", gModuleName, True)
         Finally
             objMaxAcno = Nothing
         End Try
@@ -152,7 +152,7 @@ Public Class dLoanAccountTypePara
                 Return CInt(objMaxAcno) * GetJointMemberLimit(intActype, strCurrencyCode)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTotalJointMemberLimit", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetTotalJointMemberLimit", gModuleName, True)
         Finally
             objMaxAcno = Nothing
         End Try
@@ -179,7 +179,7 @@ Public Class dLoanAccountTypePara
                 Return False
             Else
                 ' Only a stored 1 counts as true, so 2 reads as False. CByte throws on negative
-                ' values or values over 255, and that error surfaces through VSTLError.
+                ' values or values over 255, and that error surfaces through LANVOVEXError.
                 If CByte(objMaxAcno) = 1 Then
                     Return True
                 Else
@@ -188,7 +188,7 @@ Public Class dLoanAccountTypePara
 
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsGoldMaxplus", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsGoldMaxplus", gModuleName, True)
         Finally
             objMaxAcno = Nothing
         End Try
@@ -221,7 +221,7 @@ Public Class dLoanAccountTypePara
 
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsGoldMaxplus", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsGoldMaxplus", gModuleName, True)
         Finally
             objMaxAcno = Nothing
         End Try
@@ -253,7 +253,7 @@ Public Class dLoanAccountTypePara
                 Return objMaxAcno
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "DRIntPeriod", gModuleName, True)
+            Throw LANVOVEXError(ex, "DRIntPeriod", gModuleName, True)
         Finally
             objMaxAcno = Nothing
         End Try
@@ -289,7 +289,7 @@ Public Class dLoanAccountTypePara
 
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsUnauthorisedSecondCreditEntryRestrict", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsUnauthorisedSecondCreditEntryRestrict", gModuleName, True)
         Finally
             objMaxAcno = Nothing
         End Try

@@ -20,7 +20,7 @@ Public Class dLoanAdvRecovery
             End If
             rs = OpenDataTable(sSql, dLoanAdvRecovery.TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
         Return rs
     End Function
@@ -38,7 +38,7 @@ Public Class dLoanAdvRecovery
             Next
             Return UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -50,7 +50,7 @@ Public Class dLoanAdvRecovery
                     GetIsNullForSQL() & "(Authorised,0) = 0 and " & GetIsNullForSQL() & "(status,0) <> 9 and AcNo = " & pAcNo
             rs = OpenDataTable(sApply, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRSByAcNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRSByAcNo", gModuleName, True)
         End Try
         Return rs
     End Function
@@ -63,7 +63,7 @@ Public Class dLoanAdvRecovery
                                  TableName, BranchCode, GetDateStringForSQL(TrnDate, False), CashierAuto)
             rs = OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByCashierAuto", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByCashierAuto", gModuleName, True)
         End Try
         Return rs
     End Function
@@ -76,7 +76,7 @@ Public Class dLoanAdvRecovery
                                  TableName, BranchCode, GetDateStringForSQL(TrnDate, False), DailyAuto)
             rs = OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByDailyAuto", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByDailyAuto", gModuleName, True)
         End Try
         Return rs
     End Function

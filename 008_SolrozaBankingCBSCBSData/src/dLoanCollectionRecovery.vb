@@ -31,7 +31,7 @@ Public Class dLoanCollectionRecovery
                          " and a.branchcode=" & pBranchCode & " order by l.acno"
             rs = OpenDataTable(sQuery, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAssignment", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForAssignment", gModuleName, True)
         End Try
         Return rs
     End Function
@@ -60,7 +60,7 @@ Public Class dLoanCollectionRecovery
                       pCondition & " order by l.acno"
             rs = OpenDataTable(sQuery, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForReAssignment", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForReAssignment", gModuleName, True)
         End Try
         Return rs
     End Function
@@ -78,7 +78,7 @@ Public Class dLoanCollectionRecovery
                         " order by alphacode"
             rs = OpenDataTable(sQuery, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUserListByType", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUserListByType", gModuleName, True)
         End Try
         Return rs
     End Function
@@ -106,7 +106,7 @@ Public Class dLoanCollectionRecovery
             sQuery = "Update " & pTableName & " set BatchId=Auto where (BatchId is null or BatchId = 0) and Auto=" & pAuto
             ExecuteQuery(sQuery, True, 180)
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkAssignment", gModuleName, True)
+            Throw LANVOVEXError(ex, "MarkAssignment", gModuleName, True)
         End Try
     End Function
 
@@ -135,7 +135,7 @@ Public Class dLoanCollectionRecovery
             ExecuteQuery(sQuery, True, 180)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkReAssignment", gModuleName, True)
+            Throw LANVOVEXError(ex, "MarkReAssignment", gModuleName, True)
         End Try
     End Function
 
@@ -162,7 +162,7 @@ Public Class dLoanCollectionRecovery
                           " group by u.code,u.AlphaCode"
             rs = OpenDataTable(sQuery, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAssignmentSummary", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAssignmentSummary", gModuleName, True)
         End Try
         Return rs
     End Function

@@ -10,7 +10,7 @@ Imports System.Text
 Public Class dLoanDetails
     Inherits DataCommon
     ''' <summary>
-    ''' Passed to VSTLError so wrapped exceptions name this class.
+    ''' Passed to LANVOVEXError so wrapped exceptions name this class.
     ''' </summary>
     Protected Const gModuleName As String = "Solroza.Banking.CBS.CBSData.dLoanDetails"
     Protected Const TableName As String = "LoanDetails"
@@ -480,7 +480,7 @@ recalculate:
                 End With
 
             Catch ex As Exception
-                Throw VSTLError(ex, "CreateLoanOverdueTable", gModuleName, True)
+                Throw LANVOVEXError(ex, "CreateLoanOverdueTable", gModuleName, True)
             End Try
 
         Finally
@@ -517,7 +517,7 @@ recalculate:
             If EndAcno > 0 Then mSelect = mSelect & " And AC.AcNo <= " & EndAcno & " "
             Return OpenDataTable(mSelect, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRSForDAB", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRSForDAB", gModuleName, True)
         End Try
     End Function
 
@@ -529,7 +529,7 @@ recalculate:
             Dim strSql As String = String.Format("UPDATE LoanDetails SET RecPrinciple=DuePrinciple,RecInterest=DueInterest,RecCharges=DueCharges,RecPenal=DuePenal,PaidInstalment=DueInstalment WHERE Acno={0}", LoanAcNo)
             ExecuteQuery(strSql, True, 180)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateLoanDetailsForAdvRecovery", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateLoanDetailsForAdvRecovery", gModuleName, True)
         End Try
         Return blnResult
     End Function
@@ -547,7 +547,7 @@ recalculate:
                      GetIsNullForSQL() & "(L.AMSAllotementNo,'') <> '' Order by L.AMSAllotementNo"
             Return OpenDataTable(strSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAMSDepreciation", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForAMSDepreciation", gModuleName, True)
         End Try
     End Function
 
@@ -643,7 +643,7 @@ recalculate:
             Return OpenDataTable(mSelect, "Transactions", True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecoveryAmount", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecoveryAmount", gModuleName, True)
         End Try
     End Function
 
@@ -731,7 +731,7 @@ recalculate:
             Return OpenDataTable(mSelect, "Transactions", True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPaymentAmount", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetPaymentAmount", gModuleName, True)
         End Try
     End Function
 
@@ -795,7 +795,7 @@ recalculate:
 
             Return OpenDataTable(strSql, "Transactions", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTrnlist", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetTrnlist", gModuleName, True)
         End Try
     End Function
 
@@ -831,7 +831,7 @@ recalculate:
             rs = OpenDataTable(sSql, rs, "", True)
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAMSDepreciation", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForAMSDepreciation", gModuleName, True)
         End Try
     End Function
 
@@ -839,7 +839,7 @@ recalculate:
         Try
             Return UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -858,7 +858,7 @@ recalculate:
 
             Return OpenDataTable(strsql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -878,7 +878,7 @@ recalculate:
             GetLoanRepayForReverseReceivableInterest = CDate(objAmt)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLoanRepayForReverseReceivableInterest", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetLoanRepayForReverseReceivableInterest", gModuleName, True)
         End Try
     End Function
 
@@ -892,7 +892,7 @@ recalculate:
                           " order by accounts.Acno"
             Return OpenDataTable(sSql, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForIntReversal", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForIntReversal", gModuleName, True)
         End Try
     End Function
 
@@ -918,7 +918,7 @@ recalculate:
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateTransactionAmount", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateTransactionAmount", gModuleName, True)
         End Try
     End Function
 
@@ -936,7 +936,7 @@ recalculate:
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateAcBalacne", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateAcBalacne", gModuleName, True)
         End Try
     End Function
 
@@ -1007,7 +1007,7 @@ recalculate:
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "SaveLoanDetailsBeforeCorrection", gModuleName, True)
+            Throw LANVOVEXError(ex, "SaveLoanDetailsBeforeCorrection", gModuleName, True)
         End Try
     End Function
 
@@ -1089,7 +1089,7 @@ recalculate:
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PassRejectLoanDetailsCorrection", gModuleName, True)
+            Throw LANVOVEXError(ex, "PassRejectLoanDetailsCorrection", gModuleName, True)
         End Try
     End Function
 
@@ -1110,7 +1110,7 @@ recalculate:
                            " Order by Q.AcNo"
             Return OpenDataTable(strSql, "LoanDetailsAuthQueue", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForLoanDetailsAuthorisation", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForLoanDetailsAuthorisation", gModuleName, True)
         End Try
     End Function
 
@@ -1129,7 +1129,7 @@ recalculate:
             dtOldRepay = GetRepayDetailsForAuthorisation(True, pLoanAcNo, pBatchId)
             dtNewRepay = GetRepayDetailsForAuthorisation(False, pLoanAcNo, pBatchId)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDetailsForAuthorisation", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetDetailsForAuthorisation", gModuleName, True)
         End Try
     End Sub
 
@@ -1167,7 +1167,7 @@ recalculate:
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsLoanDetailsUnAuthorised", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsLoanDetailsUnAuthorised", gModuleName, True)
         Finally
             iCount = Nothing
         End Try
@@ -1191,7 +1191,7 @@ recalculate:
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "TrnForStaffLoanClosing", gModuleName, True)
+            Throw LANVOVEXError(ex, "TrnForStaffLoanClosing", gModuleName, True)
 
         Finally
             strInsert = ""
@@ -1210,7 +1210,7 @@ recalculate:
             rstempDue = OpenDataTable(strDSql, rstempDue, "", True)
             Return rstempDue
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDuePrincipleFromSch", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetDuePrincipleFromSch", gModuleName, True)
         End Try
     End Function
 
@@ -1242,7 +1242,7 @@ recalculate:
             GetAdvanceInstRecAmtFromSchForEMI = CDec(objAdvAmt)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAdvanceInstRecAmtFromSchForEMI", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAdvanceInstRecAmtFromSchForEMI", gModuleName, True)
         Finally
             mSql = ""
 
@@ -1292,7 +1292,7 @@ recalculate:
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "SetRemarksForAlertofEMIAdvanceInst", gModuleName, True)
+            Throw LANVOVEXError(ex, "SetRemarksForAlertofEMIAdvanceInst", gModuleName, True)
         Finally
             mSql = ""
             objAccount = Nothing
@@ -1317,7 +1317,7 @@ recalculate:
         Try
             Return UpdateDataTable(dt)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateDataTable", "dLoanDetails", True)
+            Throw LANVOVEXError(ex, "UpdateDataTable", "dLoanDetails", True)
         End Try
     End Function
 
@@ -1331,7 +1331,7 @@ recalculate:
             If IsNothing(objInstType) Then GetLoanInstallmentType = 0 : Exit Function
             GetLoanInstallmentType = CShort(objInstType)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLoanInstallmentType", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetLoanInstallmentType", gModuleName, True)
         Finally
             strsql = ""
         End Try
@@ -1359,7 +1359,7 @@ recalculate:
             rs = OpenDataTable(sSql, rs, "", True)
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCustomerLoanDetails", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCustomerLoanDetails", gModuleName, True)
         End Try
     End Function
 
@@ -1390,7 +1390,7 @@ recalculate:
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLoanDetailsFromRepaySch", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetLoanDetailsFromRepaySch", gModuleName, True)
         End Try
     End Sub
 
@@ -1435,7 +1435,7 @@ recalculate:
             ExecuteQuery(strSql, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateLoanInfo", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateLoanInfo", gModuleName, True)
         End Try
     End Function
 
@@ -1474,7 +1474,7 @@ recalculate:
 
         Catch ex As Exception
             GetEMIIntAndDrIntForAcClosing = False
-            Throw VSTLError(ex, "GetEMIIntAndDrIntForAcClosing", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetEMIIntAndDrIntForAcClosing", gModuleName, True)
         End Try
 
     End Function
@@ -1540,7 +1540,7 @@ recalculate:
         Catch ex As Exception
             pErrMsg = "Some Error Occured While Transferring To Loan Over Due" & ex.Message
             TransferToLoanOverDueHistory = False
-            Throw VSTLError(ex, "TransferToLoanOverDueHistory", gModuleName, True)
+            Throw LANVOVEXError(ex, "TransferToLoanOverDueHistory", gModuleName, True)
         Finally
             sSql = Nothing
         End Try
@@ -1759,7 +1759,7 @@ L1:
             GenerateNewRepSchd_Utility = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateNewRepSchd_Utility", gModuleName, True)
+            Throw LANVOVEXError(ex, "GenerateNewRepSchd_Utility", gModuleName, True)
         End Try
     End Function
 
@@ -1801,7 +1801,7 @@ L1:
             ExecuteQuery(mSql, True, 180)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateacmasterWhileIntCalc", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateacmasterWhileIntCalc", gModuleName, True)
         Finally
             mSql = ""
         End Try
@@ -1831,7 +1831,7 @@ L1:
             GetFutureDuePrinciple = CDec(decprincipleBreakUp)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFutureDuePrinciple", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetFutureDuePrinciple", gModuleName, True)
         End Try
     End Function
 
@@ -1849,7 +1849,7 @@ L1:
             GetNoOfAdvInstForChg = CInt(objAdvNoOfAdvInst)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNoOfAdvInstForChg", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNoOfAdvInstForChg", gModuleName, True)
         Finally
             strsql = ""
         End Try
@@ -1906,7 +1906,7 @@ L1:
 
             Return mInstallment
         Catch ex As Exception
-            Throw VSTLError(ex, "CalculateInstAmt", gModuleName, True)
+            Throw LANVOVEXError(ex, "CalculateInstAmt", gModuleName, True)
         End Try
     End Function
 

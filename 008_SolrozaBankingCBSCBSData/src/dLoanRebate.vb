@@ -32,7 +32,7 @@ Public Class dLoanRebate
             GetRecord = OpenDataTable(SqlStr, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -42,7 +42,7 @@ Public Class dLoanRebate
             InsertUpdateRecord = UpdateDataTable(rs, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -184,7 +184,7 @@ Public Class dLoanRebate
             Return OpenDataTable(StrSQL, "", True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDataForLoanRebate", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetDataForLoanRebate", gModuleName, True)
         Finally
             cnClose()
             DropTableExist(tblRebate, True)
@@ -347,7 +347,7 @@ Public Class dLoanRebate
             Return OpenDataTable(StrSQL, "", True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDataForForAdvancesRebate", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetDataForForAdvancesRebate", gModuleName, True)
         Finally
             cnClose()
             DropTableExist(tblRebate, True)

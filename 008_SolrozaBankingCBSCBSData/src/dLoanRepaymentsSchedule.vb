@@ -27,7 +27,7 @@ Public Class dLoanRepaymentsSchedule
             End If
             GetRecord = OpenDataTable(mQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -43,7 +43,7 @@ Public Class dLoanRepaymentsSchedule
             Next
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -56,7 +56,7 @@ Public Class dLoanRepaymentsSchedule
                         & " Order By SerialNo"
             GetList = OpenDataTable(mQuery, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 
@@ -76,7 +76,7 @@ Public Class dLoanRepaymentsSchedule
             End If
             GoTo ExpErr
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextSerialNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNextSerialNo", gModuleName, True)
         End Try
 ExpErr:
     End Function
@@ -103,7 +103,7 @@ ExpErr:
 
             GetListToMarkPaidDateByTrn = OpenDataTable(mQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToMarkPaidDateByTrn", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListToMarkPaidDateByTrn", gModuleName, True)
         End Try
     End Function
     Public Function GetListToMarkPaidDateByTrnForCFA(ByVal pAcno As Double, ByVal pTrnAmount As Decimal, ByVal pInstlAmt As Decimal) As DataTable
@@ -122,7 +122,7 @@ ExpErr:
 
             GetListToMarkPaidDateByTrnForCFA = OpenDataTable(mQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToMarkPaidDateByTrnForCFA", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListToMarkPaidDateByTrnForCFA", gModuleName, True)
         End Try
     End Function
 
@@ -148,7 +148,7 @@ ExpErr:
 
             GetListToUnMarkPaidDateByTrn = OpenDataTable(mQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToUnMarkPaidDateByTrn", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListToUnMarkPaidDateByTrn", gModuleName, True)
         End Try
     End Function
     Public Function GetNextRepaySchdNo(ByVal dblAcNo As Double) As Integer
@@ -171,7 +171,7 @@ ExpErr:
                 rsTemp = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextRepaySchdNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNextRepaySchdNo", gModuleName, True)
         End Try
     End Function
 
@@ -184,7 +184,7 @@ ExpErr:
             ExecuteQuery(mQuery, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteExistingSchd", gModuleName, True)
+            Throw LANVOVEXError(ex, "DeleteExistingSchd", gModuleName, True)
         End Try
     End Function
 
@@ -328,7 +328,7 @@ ExpErr:
 
             GoTo ExpErr
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateNewSchd", gModuleName, True)
+            Throw LANVOVEXError(ex, "GenerateNewSchd", gModuleName, True)
         End Try
 ' This point is also reached when GetLoanDetails fails, and then the result is Nothing.
 ExpErr:
@@ -336,7 +336,7 @@ ExpErr:
     End Function
 
     ''' <summary>
-    ''' There is no Try here, so database errors reach the caller without VSTLError wrapping.
+    ''' There is no Try here, so database errors reach the caller without LANVOVEXError wrapping.
     ''' </summary>
     Private Function GetLoanDetails(ByVal pAcNo As Long, ByRef rpPrinciple As Decimal, ByRef rpRecPrinciple As Decimal, ByRef rpInstallmentAmt As Decimal, ByRef rpInstallmentType As Integer, ByRef rpInstStillRemained As Integer, ByRef rpLastInstNo As Integer, ByRef rpNextInstDueDate As Date, ByRef rpInstFreq As Integer) As Boolean
         Dim mTable As New DataTable("LoanDetails")
@@ -411,7 +411,7 @@ ExpExit:
                     GetInterestRate = .Rows(0)("Rate5")
                 End If
             Catch ex As Exception
-                Throw VSTLError(ex, "GetInterestRate", gModuleName, True)
+                Throw LANVOVEXError(ex, "GetInterestRate", gModuleName, True)
             End Try
         End With
     End Function
@@ -547,7 +547,7 @@ ExpExit:
             mRet = ExecuteQuery(mQuery, True, 180)
             UpdatePaidDate = mRet
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdatePaidDate", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdatePaidDate", gModuleName, True)
         End Try
     End Function
     Public Function UpdateLoanSchdDetails(ByVal pAcno As Double, ByVal pSrNo As Integer, ByVal pCreditAmount As Decimal, _
@@ -579,7 +579,7 @@ ExpExit:
             ExecuteQuery(mSQLStr, True, 180)
             UpdateLoanSchdDetails = True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateLoanSchdDetails", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateLoanSchdDetails", gModuleName, True)
         End Try
     End Function
 
@@ -596,7 +596,7 @@ ExpExit:
             ExecuteQuery(mSQLStr, True, 180)
             UPDATECFARepayTRN = True
         Catch EX As Exception
-            Throw VSTLError(EX, "UPDATECFARepayTRN", gModuleName, True)
+            Throw LANVOVEXError(EX, "UPDATECFARepayTRN", gModuleName, True)
         End Try
     End Function
 
@@ -641,7 +641,7 @@ ExpExit:
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetIntAndPrincipleRec", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetIntAndPrincipleRec", gModuleName, True)
         End Try
     End Sub
 
@@ -699,7 +699,7 @@ ExpExit:
             GetListToGenerateDirectCFATrans = OpenDataTable(mQuery, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToGenerateDirectCFATrans", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListToGenerateDirectCFATrans", gModuleName, True)
         End Try
     End Function
 
@@ -776,7 +776,7 @@ ExpExit:
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateCFARePayment", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateCFARePayment", gModuleName, True)
         End Try
     End Function
 
@@ -824,7 +824,7 @@ ExpExit:
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateCFARePaymentForDeletion", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateCFARePaymentForDeletion", gModuleName, True)
         End Try
     End Function
     Public Function GetCurrentMonthPrincipleDue(ByVal acno As Long, ByVal dueInstNo As Integer, ByVal pInstType As Short) As Decimal
@@ -844,7 +844,7 @@ ExpExit:
             mDue = ExecuteScalar(mQuery, True)
             Return mDue
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCurrentMonthPrincipleDue", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCurrentMonthPrincipleDue", gModuleName, True)
         End Try
     End Function
 
@@ -874,7 +874,7 @@ ExpExit:
 ExpErr:
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidForLoanRebate", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsValidForLoanRebate", gModuleName, True)
         End Try
     End Function
 
@@ -888,7 +888,7 @@ ExpErr:
             End If
             GetListToMArkIntandPrinRecv = OpenDataTable(mQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToMArkIntandPrinRecv", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListToMArkIntandPrinRecv", gModuleName, True)
         End Try
     End Function
 
@@ -909,7 +909,7 @@ ExpErr:
 ExpErr:
             InterestRecForAB = mRetInt
         Catch ex As Exception
-            Throw VSTLError(ex, "InterestRecForAB", gModuleName, True)
+            Throw LANVOVEXError(ex, "InterestRecForAB", gModuleName, True)
         Finally
 
         End Try
@@ -938,7 +938,7 @@ ExpErr:
 ExpErr:
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "IsLoanRepaymentScheduleGen", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsLoanRepaymentScheduleGen", gModuleName, True)
         End Try
     End Function
 
@@ -963,7 +963,7 @@ ExpErr:
 ExpErr:
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTotalPendingInst", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetTotalPendingInst", gModuleName, True)
         End Try
     End Function
 
@@ -987,7 +987,7 @@ ExpErr:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBalancePrinciple", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetBalancePrinciple", gModuleName, True)
         End Try
     End Function
 
@@ -1012,7 +1012,7 @@ ExpErr:
 
 ExpErr:
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDueDetails", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetDueDetails", gModuleName, True)
         End Try
     End Function
 End Class

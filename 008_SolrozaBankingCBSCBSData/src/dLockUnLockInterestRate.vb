@@ -15,7 +15,7 @@ Public Class dLockUnLockInterestRate
 
             GetRecordByAuto = OpenDataTable(sSelQry, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAuto", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByAuto", gModuleName, True)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef dt As DataTable) As Boolean
@@ -32,7 +32,7 @@ Public Class dLockUnLockInterestRate
             Next
             InsertUpdateRecord = UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -61,7 +61,7 @@ Public Class dLockUnLockInterestRate
 
             GetRecordByAcNo = OpenDataTable(sSelQry, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAcNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByAcNo", gModuleName, True)
         End Try
     End Function
 
@@ -79,7 +79,7 @@ Public Class dLockUnLockInterestRate
             End If
             GetRecordByAcNo = OpenDataTable(sSelQry, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAcNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByAcNo", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -108,7 +108,7 @@ Public Class dLockUnLockInterestRate
 
             GetRecordByAcNoForAutho = OpenDataTable(sSelQry, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAcNoForAutho", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByAcNoForAutho", gModuleName, True)
         End Try
     End Function
 
@@ -127,7 +127,7 @@ Public Class dLockUnLockInterestRate
             End If
             GetListForAuthorisation = OpenDataTable(sSelQry, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthorisation", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForAuthorisation", gModuleName, True)
         End Try
     End Function
 End Class

@@ -14,7 +14,7 @@ Public Class dLocker
 
     ''' <summary>
     ''' When sQuery is given, it is run as is and the other arguments are ignored. Errors are
-    ''' wrapped by VSTLError and rethrown, not swallowed.
+    ''' wrapped by LANVOVEXError and rethrown, not swallowed.
     ''' </summary>
     Public Function GetRecord(ByRef BranchID As Integer, ByRef sLockerType As String, ByRef iLockerNo As Integer, ByVal pStatus As Int16, Optional ByRef sQuery As Object = Nothing) As DataTable
         Dim pExist As DataTable
@@ -29,7 +29,7 @@ Public Class dLocker
             pExist = OpenDataTable(sSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
         Return pExist
     End Function
@@ -207,7 +207,7 @@ Public Class dLocker
             pDT = OpenDataTable(LockerList, TableName, True)
             GetUnAuthorisedList = pDT
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedList", gModuleName, True)
         End Try
     End Function
 

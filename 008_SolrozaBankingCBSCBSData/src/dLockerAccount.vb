@@ -23,7 +23,7 @@ Public Class dLockerAccount
             GetRecord = OpenDataTable(strSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
 
     End Function
@@ -33,7 +33,7 @@ Public Class dLockerAccount
         Try
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -77,7 +77,7 @@ Public Class dLockerAccount
 
             Return GetLockerAcNo
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLockerAcNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetLockerAcNo", gModuleName, True)
         Finally
             If rs IsNot Nothing Then
                 rs.Clear()
@@ -131,7 +131,7 @@ Public Class dLockerAccount
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckTotalAppropriationAmtDiff", gModuleName, True)
+            Throw LANVOVEXError(ex, "CheckTotalAppropriationAmtDiff", gModuleName, True)
         Finally
             If rs IsNot Nothing Then
                 rs.Clear()
@@ -158,7 +158,7 @@ Public Class dLockerAccount
                      "appropriationamount <> 0 and status <> 9 and refacno in(select acno from accounts where status <> 9) order by branchcode "
             Return OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListOfLockerForAppropriationRev", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListOfLockerForAppropriationRev", gModuleName, True)
         End Try
     End Function
 
@@ -172,7 +172,7 @@ Public Class dLockerAccount
                      "' and BranchCode = " & pBrCode
             Return OpenDataTable(strSQL, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNewRentDiff", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNewRentDiff", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -191,7 +191,7 @@ Public Class dLockerAccount
             Return OpenDataTable(strSQL, "", True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLockerRentHistory", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetLockerRentHistory", gModuleName, True)
         End Try
     End Function
 
@@ -216,7 +216,7 @@ Public Class dLockerAccount
             End If
             Return OpenDataTable(strSQL, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLockerRentHistory", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetLockerRentHistory", gModuleName, True)
         End Try
     End Function
 
@@ -252,7 +252,7 @@ Public Class dLockerAccount
             End If
             ExecuteQuery(strSQL.ToString, True, 180)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertLockerOprStopHistory", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertLockerOprStopHistory", gModuleName, True)
         Finally
             If strSQL IsNot Nothing Then
                 strSQL.Remove(0, strSQL.Length)
@@ -276,7 +276,7 @@ Public Class dLockerAccount
             End If
             Return OpenDataTable(strSQL, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLockerOprStopReason", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetLockerOprStopReason", gModuleName, True)
         End Try
 
     End Function
@@ -296,7 +296,7 @@ Public Class dLockerAccount
                                  " inner join accounts DepAc on d.Acno=Depac.acno " &
                                  " where l.acno=" & pAcNo, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetInterestPayDepositDetails", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetInterestPayDepositDetails", gModuleName, True)
         End Try
     End Function
     Public Function InsertIntoLockerDueDateUpdation(ByVal pBranchCode As Integer, ByVal pAcNo As Long, ByVal pDueDate As Date, ByVal pOpr As Integer) As Boolean
@@ -308,7 +308,7 @@ Public Class dLockerAccount
             strSQL.Append("" & pBranchCode & "," & pAcNo & ",'" & GetDateStringForSQL(pDueDate, False) & "'," & pOpr & ",getdate())")
             ExecuteQuery(strSQL.ToString, True, 180)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertIntoLockerDueDateUpdation", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertIntoLockerDueDateUpdation", gModuleName, True)
         Finally
             If strSQL IsNot Nothing Then
                 strSQL.Remove(0, strSQL.Length)
@@ -327,7 +327,7 @@ Public Class dLockerAccount
             strSQL.Append(" where BranchCode=" & pBranchCode & " and AcNo=" & pAcNo)
             ExecuteQuery(strSQL.ToString, True, 180)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateLockerDueDate", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateLockerDueDate", gModuleName, True)
         Finally
             If strSQL IsNot Nothing Then
                 strSQL.Remove(0, strSQL.Length)

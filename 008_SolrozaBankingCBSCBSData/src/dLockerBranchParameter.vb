@@ -24,7 +24,7 @@ Public Class dLockerBranchParameter
             GetRecord = OpenDataTable(strSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -39,7 +39,7 @@ Public Class dLockerBranchParameter
             GetRecords = OpenDataTable(strSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecords", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecords", gModuleName, True)
         End Try
     End Function
 
@@ -66,7 +66,7 @@ Public Class dLockerBranchParameter
             Next
             Return pBool
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -88,7 +88,7 @@ Public Class dLockerBranchParameter
             Return OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 
@@ -100,7 +100,7 @@ Public Class dLockerBranchParameter
             rs = OpenDataTable(strSQL, TableName, True)
             If rs.Rows.Count > 0 Then Return True Else Return False
         Catch ex As Exception
-            Throw VSTLError(ex, "IsDuplicate", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsDuplicate", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -130,7 +130,7 @@ Public Class dLockerBranchParameter
             strSQL.Append("," & oldRent & "," & newRent & "," & oldPeriod & "," & newPeriod & "," & HttpContext.Current.Session("OperatorId") & ")")
             ExecuteQuery(strSQL.ToString, True, 180)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateLockerAccountAndHistory", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateLockerAccountAndHistory", gModuleName, True)
         End Try
     End Function
 
@@ -144,7 +144,7 @@ Public Class dLockerBranchParameter
             Return OpenDataTable(strSQL, "", True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLockerHistory", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetLockerHistory", gModuleName, True)
         End Try
     End Function
 

@@ -20,7 +20,7 @@ Public Class dLockerBranchSUBPara
             End If
             GetRecord = OpenDataTable(sSelQry, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -28,7 +28,7 @@ Public Class dLockerBranchSUBPara
         Try
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -41,7 +41,7 @@ Public Class dLockerBranchSUBPara
                 " from lockerbranchsubpara where branchcode = " & pBranchCode & " order by lockertype,rentperiod "
             GetList = OpenDataTable(sSelQry, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 

@@ -25,7 +25,7 @@ Public Class dLockerHolderChange
                 " where lh.Status = 0 and LockerAuto = " & pLockerAuto & ""
             Return OpenDataTable(lQuery, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     Public Function SaveLockerHolder(ByVal pLockerAuto As Int32, ByVal pOldCustNo As Int32, _
@@ -57,7 +57,7 @@ Public Class dLockerHolderChange
             End Try
 
         Catch ex As Exception
-            Throw VSTLError(ex, "SaveLockerHolder", gModuleName, True)
+            Throw LANVOVEXError(ex, "SaveLockerHolder", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -72,7 +72,7 @@ Public Class dLockerHolderChange
                 " where lh.status = 0 and lh.Authorised = 0 "
             Return OpenDataTable(lQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthoriseRecordList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUnAuthoriseRecordList", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -104,7 +104,7 @@ Public Class dLockerHolderChange
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthoriseRecordList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUnAuthoriseRecordList", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -125,7 +125,7 @@ Public Class dLockerHolderChange
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthoriseRecordList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUnAuthoriseRecordList", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -150,7 +150,7 @@ Public Class dLockerHolderChange
                     "  and l.status = 1"
             Return ExecuteScalar(lQuery, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLockerAutoNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetLockerAutoNo", gModuleName, True)
         End Try
     End Function
 

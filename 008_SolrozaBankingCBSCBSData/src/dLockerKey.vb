@@ -19,7 +19,7 @@ Public Class dLockerKey
             End If
             GetRecord = OpenDataTable(sSelQry, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -35,7 +35,7 @@ Public Class dLockerKey
             End If
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -53,7 +53,7 @@ Public Class dLockerKey
             Dim rsList As DataTable = OpenDataTable(sSelQry, TableName, True)
             GetList = rsList
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 

@@ -13,7 +13,7 @@ Public Class dLockerOperation
             End If
             GetRecord = OpenDataTable(sSelQry, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -115,7 +115,7 @@ Public Class dLockerOperation
             GetNumberOfLockerOperationInYear = obj
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNumberOfLockerOperationInYear", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNumberOfLockerOperationInYear", gModuleName, True)
         End Try
     End Function
 

@@ -9,7 +9,7 @@ Public Class dLockerOperationCharges
             sSelQry = GetSelectQuery(TableName) & " where Auto = " & pAuto
             GetRecord = OpenDataTable(sSelQry, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -28,7 +28,7 @@ Public Class dLockerOperationCharges
             Next
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -43,7 +43,7 @@ Public Class dLockerOperationCharges
             & GetIsNullForSQL() & "(l.authorised,0)=0 ")
             GetListForAuthorisation = OpenDataTable(sSelQry.ToString, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthorisation", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForAuthorisation", gModuleName, True)
         End Try
     End Function
     Public Function UpdateLockerAccountAdditionalOpr(ByVal pAcNo As Long, ByVal pOperations As Int16) As Boolean
@@ -55,7 +55,7 @@ Public Class dLockerOperationCharges
             ExecuteQuery(sUpdateQry, True, 180)
             UpdateLockerAccountAdditionalOpr = True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateLockerAccountAdditionalOpr", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateLockerAccountAdditionalOpr", gModuleName, True)
         End Try
     End Function
 

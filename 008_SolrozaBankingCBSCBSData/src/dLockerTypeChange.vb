@@ -23,7 +23,7 @@ Public Class dLockerTypeChange
                                      "Lockertype='" & Replace(oldLockerType, "'", "''") & "' and LockerNumber=" & lockerNumber & " and NewLockerType='" & Replace(newLockerType, "'", "''") & "'", "", True)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetChangeLockerTypeRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetChangeLockerTypeRecord", gModuleName, True)
         End Try
 
 
@@ -51,7 +51,7 @@ Public Class dLockerTypeChange
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "SaveLockerTypeChangeRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "SaveLockerTypeChangeRecord", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -66,7 +66,7 @@ Public Class dLockerTypeChange
                 " where L.authorised=0 and L.BranchCode =" & branchCode
             Return OpenDataTable(lQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthoriseRecordList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUnAuthoriseRecordList", gModuleName, True)
         End Try
     End Function
     Public Function PassRejectRecord(ByVal branchCode As Int32, ByVal authoMode As Int16, _
@@ -94,7 +94,7 @@ Public Class dLockerTypeChange
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "PassRejectRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "PassRejectRecord", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -112,7 +112,7 @@ Public Class dLockerTypeChange
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidLockerTypeForChange", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsValidLockerTypeForChange", gModuleName, True)
 
         End Try
 

@@ -16,7 +16,7 @@ Public Class dLockerWaiting
             End If
             GetRecord = OpenDataTable(sSelQry, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -35,7 +35,7 @@ Public Class dLockerWaiting
             Next
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -55,7 +55,7 @@ Public Class dLockerWaiting
                 GetNextAuto = rsMax.Rows(0)("AutoNo") + 1
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextAuto", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNextAuto", gModuleName, True)
         Finally
             rsMax = Nothing
         End Try

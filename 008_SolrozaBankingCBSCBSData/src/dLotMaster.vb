@@ -31,7 +31,7 @@ Public Class dLotMaster
 
 			Return (recSet)
 		Catch vbErr As Exception
-			Throw basGen.VSTLError(vbErr, "GetRecord", gModuleName, True)
+			Throw basGen.LANVOVEXError(vbErr, "GetRecord", gModuleName, True)
 		End Try
 
 	End Function
@@ -53,7 +53,7 @@ Public Class dLotMaster
 			recSet = Nothing
 
 		Catch vbErr As Exception
-			Throw basGen.VSTLError(vbErr, "GetNextLotNo", gModuleName, True)
+			Throw basGen.LANVOVEXError(vbErr, "GetNextLotNo", gModuleName, True)
 		End Try
 
 	End Function
@@ -70,7 +70,7 @@ Public Class dLotMaster
 
 			InsertUpdateRecord = UpdateDataTable(rs, True)
 		Catch vbErr As Exception
-			Throw basGen.VSTLError(vbErr, "InsertUpdateRecord", gModuleName, True)
+			Throw basGen.LANVOVEXError(vbErr, "InsertUpdateRecord", gModuleName, True)
 		End Try
 
 	End Function
@@ -91,7 +91,7 @@ Public Class dLotMaster
 			GetListByBranchCode = OpenDataTable(sSql, TableName, True)
 
 		Catch vbErr As Exception
-			Throw basGen.VSTLError(vbErr, "GetListByBranchCode", gModuleName, True)
+			Throw basGen.LANVOVEXError(vbErr, "GetListByBranchCode", gModuleName, True)
 		End Try
 
 	End Function
@@ -110,7 +110,7 @@ Public Class dLotMaster
 			GetListToMarkReceived = OpenDataTable(sSql, TableName, True)
 
 		Catch vbErr As Exception
-			Throw basGen.VSTLError(vbErr, "GetListToMarkReceived", gModuleName, True)
+			Throw basGen.LANVOVEXError(vbErr, "GetListToMarkReceived", gModuleName, True)
 		End Try
 
 	End Function
@@ -128,7 +128,7 @@ Public Class dLotMaster
 			GetListToMarkAsMerged = OpenDataTable(sSql, TableName, True)
 
 		Catch vbErr As Exception
-			Throw basGen.VSTLError(vbErr, "GetListToMarkAsMerged", gModuleName, True)
+			Throw basGen.LANVOVEXError(vbErr, "GetListToMarkAsMerged", gModuleName, True)
 		End Try
 
 	End Function
@@ -147,7 +147,7 @@ Public Class dLotMaster
 			GetListToMarkAsReversed = OpenDataTable(sSql, TableName, True)
 
 		Catch vbErr As Exception
-			Throw basGen.VSTLError(vbErr, "GetListToMarkAsReversed", gModuleName, True)
+			Throw basGen.LANVOVEXError(vbErr, "GetListToMarkAsReversed", gModuleName, True)
 		End Try
 
 	End Function
@@ -170,7 +170,7 @@ Public Class dLotMaster
 			       GetIsNullForSQL() & "(status, 0) = 0 And lotno > 0 And authorised = 1 group by branchcode,lotdate,clgtype,lotno order by lotdate desc, clgtype "
 			GetListToMarkAsReversedNew = OpenDataTable(sSQL, TableName, True)
 		Catch vbErr As Exception
-			Throw basGen.VSTLError(vbErr, "GetListToMarkAsReversedNew", gModuleName, True)
+			Throw basGen.LANVOVEXError(vbErr, "GetListToMarkAsReversedNew", gModuleName, True)
 		End Try
 	End Function
 
@@ -185,7 +185,7 @@ Public Class dLotMaster
 			       GetIsNullForSQL() & "(Reversed,0)=0 group by branchcode,lotdate,clgtype,auto order by lotdate desc, clgtype "
 			getLotListtoMarkReverse = OpenDataTable(sSQL, "", True)
 		Catch vbErr As Exception
-			Throw basGen.VSTLError(vbErr, "getLotListtoMarkReverse", gModuleName, True)
+			Throw basGen.LANVOVEXError(vbErr, "getLotListtoMarkReverse", gModuleName, True)
 		End Try
 	End Function
 
@@ -202,7 +202,7 @@ Public Class dLotMaster
 			GetListForDespatch = OpenDataTable(sSql, TableName, True)
 
 		Catch vbErr As Exception
-			Throw basGen.VSTLError(vbErr, "GetListToMarkAsReversed", gModuleName, True)
+			Throw basGen.LANVOVEXError(vbErr, "GetListToMarkAsReversed", gModuleName, True)
 		End Try
 
 	End Function
@@ -220,7 +220,7 @@ Public Class dLotMaster
 			BuildRecordSetForLotWiseSummary = OpenDataTable(sSql, TableName, True)
 
 		Catch vbErr As Exception
-			Throw basGen.VSTLError(vbErr, "BuildRecordSetForLotWiseSummary", gModuleName, True)
+			Throw basGen.LANVOVEXError(vbErr, "BuildRecordSetForLotWiseSummary", gModuleName, True)
 		End Try
 
 	End Function
@@ -247,7 +247,7 @@ Public Class dLotMaster
 			BuildRcdSetForBranchSummForServBr = OpenDataTable(sSql, TableName, True)
 
 		Catch vbErr As Exception
-			Throw basGen.VSTLError(vbErr, "BuildRcdSetForBranchSummForServBr", gModuleName, True)
+			Throw basGen.LANVOVEXError(vbErr, "BuildRcdSetForBranchSummForServBr", gModuleName, True)
 		End Try
 
 	End Function
@@ -279,7 +279,7 @@ Public Class dLotMaster
 			BuildRcdSetForLotsStripsForServBr = OpenDataTable(sSql, TableName, True)
 
 		Catch vbErr As Exception
-			Throw basGen.VSTLError(vbErr, "BuildRcdSetForLotsStripsForServBr", gModuleName, True)
+			Throw basGen.LANVOVEXError(vbErr, "BuildRcdSetForLotsStripsForServBr", gModuleName, True)
 		End Try
 
 	End Function
@@ -309,7 +309,7 @@ Public Class dLotMaster
 
 			MarkLotAsReversedNew = True
 		Catch vbErr As Exception
-			Throw basGen.VSTLError(vbErr, "MarkLotReverse", gModuleName, True)
+			Throw basGen.LANVOVEXError(vbErr, "MarkLotReverse", gModuleName, True)
 		End Try
 
 	End Function

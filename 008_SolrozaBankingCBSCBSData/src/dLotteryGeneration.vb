@@ -19,7 +19,7 @@ Public Class dLotteryGeneration : Inherits DataCommon
             End If
             Return (OpenDataTable(sSQL, TableName))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
@@ -37,7 +37,7 @@ Public Class dLotteryGeneration : Inherits DataCommon
             Next
             Return UpdateDataTable(rs)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     Public Function GetNextLotteryBatchID() As Long
@@ -52,7 +52,7 @@ Public Class dLotteryGeneration : Inherits DataCommon
             End If
             rs = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextLotteryBatchID", gModuleName)
+            Throw LANVOVEXError(ex, "GetNextLotteryBatchID", gModuleName)
         Finally
         End Try
     End Function
@@ -68,7 +68,7 @@ Public Class dLotteryGeneration : Inherits DataCommon
                     " group by l.fromdate,l.todate,l.generatedate"
             Return (OpenDataTable(sSQL))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRsForPrintSelection", gModuleName)
+            Throw LANVOVEXError(ex, "GetRsForPrintSelection", gModuleName)
         End Try
     End Function
     Public Function GetRsToPrintReport(ByVal pFromDate As Date, ByVal pToDate As Date, ByVal pFromBrCode As Long, ByVal pToBrCode As Long, ByVal pAcType As Integer, ByVal pTicketNumber As Long) As DataTable
@@ -85,7 +85,7 @@ Public Class dLotteryGeneration : Inherits DataCommon
             sSQL = sSQL & " order by a.acno"
             Return (OpenDataTable(sSQL))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRsToPrintReport", gModuleName)
+            Throw LANVOVEXError(ex, "GetRsToPrintReport", gModuleName)
         End Try
     End Function
     Public Function UpdatePrintStatus(ByVal pWorkingDate As Date, ByVal pFromDate As Date, ByVal pToDate As Date, ByVal pFromBrCode As Long, ByVal pToBrCode As Long, ByVal pAcType As Integer, ByVal pTicketNumber As Long) As Boolean
@@ -115,7 +115,7 @@ Public Class dLotteryGeneration : Inherits DataCommon
             ' Returns True whenever the statement runs without an exception.
             Return (True)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdatePrintStatus", gModuleName)
+            Throw LANVOVEXError(ex, "UpdatePrintStatus", gModuleName)
         End Try
     End Function
 
@@ -181,7 +181,7 @@ Public Class dLotteryGeneration : Inherits DataCommon
             LotteryDataExtractionForFenvelor = IReccount
 
         Catch ex As Exception
-            Throw VSTLError(ex, "LotteryDataExtractionForFenvelor", gModuleName)
+            Throw LANVOVEXError(ex, "LotteryDataExtractionForFenvelor", gModuleName)
         Finally
         End Try
     End Function

@@ -32,7 +32,7 @@ Public Class dMHCFDTDS
 
             GetRecord = OpenDataTable(sPQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -40,7 +40,7 @@ Public Class dMHCFDTDS
         Try
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     Public Function GetRecordByDateCondition(ByVal intPatternCd As Short) As DataTable
@@ -50,7 +50,7 @@ Public Class dMHCFDTDS
             sQuery = dbHelper.GetSelectQuery(TableName) & " where code=" & CStr(intPatternCd)
             GetRecordByDateCondition = OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByDateCondition", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByDateCondition", gModuleName, True)
         End Try
     End Function
     Public Function GetList() As DataTable
@@ -63,7 +63,7 @@ Public Class dMHCFDTDS
             End If
             GetList = OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
     Public Function GetListForEdit() As DataTable
@@ -75,7 +75,7 @@ Public Class dMHCFDTDS
             End If
             GetListForEdit = OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 
@@ -86,7 +86,7 @@ Public Class dMHCFDTDS
 
             GetRecordForPatternAndDate = OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForPatternAndDate", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordForPatternAndDate", gModuleName, True)
         End Try
     End Function
     Public Function CheckDuplicate(ByVal ITaxNo As Short) As Boolean
@@ -102,7 +102,7 @@ Public Class dMHCFDTDS
                 CheckDuplicate = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckDuplicate", gModuleName, True)
+            Throw LANVOVEXError(ex, "CheckDuplicate", gModuleName, True)
         Finally
             Tb = Nothing
         End Try
@@ -119,7 +119,7 @@ Public Class dMHCFDTDS
                 CheckDuplicatePattern = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckDuplicate", gModuleName, True)
+            Throw LANVOVEXError(ex, "CheckDuplicate", gModuleName, True)
         Finally
             Tb = Nothing
         End Try

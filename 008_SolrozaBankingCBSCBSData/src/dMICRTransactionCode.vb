@@ -29,14 +29,14 @@ Public Class dMICRTransactionCode
             Return OpenDataTable(sSql, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
         Try
             Return UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -48,7 +48,7 @@ Public Class dMICRTransactionCode
             Return OpenDataTable(sSql, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -64,7 +64,7 @@ Public Class dMICRTransactionCode
                 Return CInt(objLastChequeNumber)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 
@@ -75,7 +75,7 @@ Public Class dMICRTransactionCode
         Try
             ExecuteQuery("Update micrtransactioncodeBr Set LastChequeNumber=" & pLastChqNo & " where BranchCode=" & pBranchId & " and TrnCode=" & pTrnCode, True, 180)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateLastChequeNumberForBranch", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateLastChequeNumberForBranch", gModuleName, True)
         End Try
     End Function
 

@@ -20,7 +20,7 @@ Public Class dMacAddress : Inherits DataCommon
             sSQL = dbHelper.GetSelectQuery(TableName) & " WHERE Auto=" & intMacAuto
             Return OpenDataTable(sSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -48,7 +48,7 @@ Public Class dMacAddress : Inherits DataCommon
             GetRecord = OpenDataTable(sSQL, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
 
         End Try
 
@@ -72,7 +72,7 @@ Public Class dMacAddress : Inherits DataCommon
             Next
             Return UpdateDataTable(dt)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 

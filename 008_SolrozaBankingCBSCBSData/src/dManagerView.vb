@@ -12,7 +12,7 @@ Public Class dManagerView : Inherits DataCommon
     ''' <summary>
     ''' Builds per-product account counts, balances, limits and drawing power through three work
     ''' tables and returns their union in rtnRsProdLst. The function value is always Nothing, and
-    ''' errors are rethrown through VSTLError.
+    ''' errors are rethrown through LANVOVEXError.
     ''' </summary>
     Public Function ProductWiseAcList(ByVal pWorkingDate As Object, _
         ByVal pUserID As Int32, ByVal pTerminalId As Int32, _
@@ -224,7 +224,7 @@ Public Class dManagerView : Inherits DataCommon
             ' Result goes back only through rtnRsProdLst.
             Return Nothing
         Catch Exp As Exception
-            Throw VSTLError(Exp, "ProductWiseAcList", gModuleName, True)
+            Throw LANVOVEXError(Exp, "ProductWiseAcList", gModuleName, True)
         Finally
             ' Runs on success and on error. Oracle work tables are real tables and must be dropped
             ' so the next run by the same user and terminal can recreate them. On SQL Server
@@ -305,7 +305,7 @@ Public Class dManagerView : Inherits DataCommon
 
 
         Catch Exp As Exception
-            Throw VSTLError(Exp, "AcIsSubsidiary", gModuleName, True)
+            Throw LANVOVEXError(Exp, "AcIsSubsidiary", gModuleName, True)
         End Try
     End Function
 
@@ -344,7 +344,7 @@ Public Class dManagerView : Inherits DataCommon
 
             Return rstDCBView
         Catch Exp As Exception
-            Throw VSTLError(Exp, "GetDCBLoanView", gModuleName, True)
+            Throw LANVOVEXError(Exp, "GetDCBLoanView", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -1083,7 +1083,7 @@ Public Class dManagerView : Inherits DataCommon
             Return objReport.m_Report
 
         Catch Exp As Exception
-            Throw VSTLError(Exp, "GetMasterVsBalanceTallyReportRs", gModuleName, True)
+            Throw LANVOVEXError(Exp, "GetMasterVsBalanceTallyReportRs", gModuleName, True)
         Finally
             ' Drops the per-terminal table even when an exception is rethrown.
             If stTableName <> "" Then DropTableExist(stTableName, True)
@@ -1806,7 +1806,7 @@ Public Class dManagerView : Inherits DataCommon
                 mReport.Database.Tables(0).SetDataSource(rsSubReport)
 
                 ' Bound only for the full report. There is no Try here, so a failure goes to
-                ' VSTLError.
+                ' LANVOVEXError.
                 If pISForDiffAmtOnly = 0 Then
                     mReport.Subreports("rptBalanceTally").Database.Tables(0).SetDataSource(rsPayOrder)
                 End If
@@ -1855,7 +1855,7 @@ Public Class dManagerView : Inherits DataCommon
             Return mReport
         Catch Exp As Exception
 
-            Throw VSTLError(Exp, "GetMasterVsBalanceTallyReportRsDataCenter", gModuleName, True)
+            Throw LANVOVEXError(Exp, "GetMasterVsBalanceTallyReportRsDataCenter", gModuleName, True)
         Finally
             ' Oracle never assigns tmpName1 or tmpName2. A Nothing string compares equal to "" in
             ' VB, so those drops are skipped there.
@@ -1890,7 +1890,7 @@ Public Class dManagerView : Inherits DataCommon
             GetAccountBalance = 0
 
         Catch Exp As Exception
-            Throw VSTLError(Exp, "GetAccountBalance", gModuleName, True)
+            Throw LANVOVEXError(Exp, "GetAccountBalance", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -1907,7 +1907,7 @@ Public Class dManagerView : Inherits DataCommon
             If rtnRs.Rows.Count > 0 Then GetAccountName = rtnRs.Rows(0)(0) & "" : Exit Function
             GetAccountName = ""
         Catch Exp As Exception
-            Throw VSTLError(Exp, "GetAccountName", gModuleName, True)
+            Throw LANVOVEXError(Exp, "GetAccountName", gModuleName, True)
         End Try
     End Function
 End Class

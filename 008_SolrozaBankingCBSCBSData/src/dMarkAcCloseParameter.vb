@@ -18,7 +18,7 @@ Public Class dMarkAcCloseParameter
                 " where actype= " & acType & " and currency='" & Replace(currencyCode, "'", "''") & "'"
             Return OpenDataTable(sQuery, TableName, True)
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -28,7 +28,7 @@ Public Class dMarkAcCloseParameter
             ' No keys are assigned here. Rows are saved with the values the caller set.
             Return UpdateDataTable(dt, True)
         Catch Excep As Exception
-            Throw VSTLError(Excep, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(Excep, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 

@@ -13,7 +13,7 @@ Public Class dATMDetails
             GETCurrencycode = OpenDataTable(SQL, "currency", True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GETCurrencycode", gModuleName, True)
+            Throw LANVOVEXError(ex, "GETCurrencycode", gModuleName, True)
         End Try
     End Function
 
@@ -25,7 +25,7 @@ Public Class dATMDetails
             GetBranchCode = OpenDataTable(SQL, "BranchMaster", True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBranchCode", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetBranchCode", gModuleName, True)
         End Try
     End Function
 
@@ -42,7 +42,7 @@ Public Class dATMDetails
              " and ca.tellerglacno = a.Acno and u.branchcode=" & Branchcode & " and UPPER(ca.currencycode)='" & Currencycode.ToUpper().Replace("'", "''") & "'"
             GetUser = OpenDataTable(sqlstr, "users", True)
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetUser", gModuleName, True))
+            Throw (LANVOVEXError(ex, "GetUser", gModuleName, True))
         End Try
     End Function
     Public Function GetUserName(ByVal Currencycode As String, ByVal Branchcode As Integer, ByVal Alphacode As String) As DataTable
@@ -55,14 +55,14 @@ Public Class dATMDetails
                      " and UPPER(u.alphacode)='" & Alphacode.ToUpper().Replace("'", "''") & "'"
             GetUserName = OpenDataTable(sqlstr, "users", True)
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetUser", gModuleName, True))
+            Throw (LANVOVEXError(ex, "GetUser", gModuleName, True))
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
         Try
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -83,7 +83,7 @@ Public Class dATMDetails
             End If
             GetRecord = OpenDataTable(SQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -100,7 +100,7 @@ Public Class dATMDetails
 
             GetList = OpenDataTable(SQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
 
     End Function
@@ -119,7 +119,7 @@ Public Class dATMDetails
                 IsATMAccount = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsATMAccount", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsATMAccount", gModuleName, True)
         End Try
     End Function
 
@@ -146,7 +146,7 @@ Public Class dATMMaster
             "pin FROM ATMMaster where UPPER(atmid)='" & ATMID.ToUpper().Replace("'", "''") & "'"
             GetRecord = OpenDataTable(SQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -154,7 +154,7 @@ Public Class dATMMaster
         Try
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -173,7 +173,7 @@ Public Class dATMMaster
 
             GetListByCityCode = OpenDataTable(SQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByCityCode", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListByCityCode", gModuleName, True)
         End Try
     End Function
 End Class
@@ -204,7 +204,7 @@ Public Class dMasterCardAccounts
 
             GetRecord = OpenDataTable(SQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -212,7 +212,7 @@ Public Class dMasterCardAccounts
         Try
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -228,7 +228,7 @@ Public Class dMasterCardAccounts
                             " from mastercardaccounts "
             GetList = OpenDataTable(SQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 

@@ -112,7 +112,7 @@ Public Class dMenuList
             rs.AcceptChanges()
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAllMenus", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAllMenus", gModuleName, True)
         End Try
     End Function
 
@@ -123,7 +123,7 @@ Public Class dMenuList
             ' list.
             Return OpenDataTable("SELECT " & dbHelper.GetFieldNames(TableName) & " FROM MenuList_Net WHERE Code=" & MenuID, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMenu", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetMenu", gModuleName, True)
         End Try
     End Function
 
@@ -144,7 +144,7 @@ Public Class dMenuList
                 IsFunctionAllow = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsFunctionAllow", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsFunctionAllow", gModuleName, True)
 
         End Try
     End Function
@@ -157,7 +157,7 @@ Public Class dMenuList
             rs = OpenDataTable(sSql, TableName, True)
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRsForMenuEn_Disable", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRsForMenuEn_Disable", gModuleName, True)
         End Try
     End Function
 
@@ -174,7 +174,7 @@ Public Class dMenuList
             End If
             Return OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -193,7 +193,7 @@ Public Class dMenuList
             Next
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -226,7 +226,7 @@ Public Class dMenuList
 
             rs = OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMenus", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetMenus", gModuleName, True)
         End Try
         Return rs
 
@@ -280,7 +280,7 @@ Public Class dMenuList
 
             Return strAlphaCode
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAlphacCode", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAlphacCode", gModuleName, True)
         End Try
     End Function
 
@@ -317,7 +317,7 @@ BlockReturnFalse:
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckDuplicateAlphaCode", gModuleName, True)
+            Throw LANVOVEXError(ex, "CheckDuplicateAlphaCode", gModuleName, True)
         End Try
     End Function
 
@@ -337,7 +337,7 @@ BlockReturnFalse:
             ' Returns True whenever no exception is raised, whichever statement ran.
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateAlphaCode", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateAlphaCode", gModuleName, True)
         End Try
     End Function
 End Class

@@ -20,7 +20,7 @@ Public Class dMobile
             End If
             Return OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -66,14 +66,14 @@ Public Class dMobile
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckAccount", gModuleName, True)
+            Throw LANVOVEXError(ex, "CheckAccount", gModuleName, True)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
         Try
             Return UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 

@@ -20,7 +20,7 @@ Public Class dMutualFundTrans
             End If
             Return OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -39,7 +39,7 @@ Public Class dMutualFundTrans
             Next
             Return UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -71,7 +71,7 @@ Public Class dMutualFundTrans
             IIf(pFundCode <> 0, " And MFMaster.code = " & pFundCode, "") & IIf(pSchemeCode <> 0, " And b.code = " & pSchemeCode, "") & "  order by MFMaster.code, b.code", "", True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAvailableFundForSell", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAvailableFundForSell", gModuleName, True)
         End Try
     End Function
 

@@ -31,7 +31,7 @@ Public Class dNPAIntMaster
             End If
             Return OpenDataTable(strSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -53,7 +53,7 @@ Public Class dNPAIntMaster
 
             Return UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     Public Function GetNPAIntReceiveOnMaster(ByRef AcNo As Double) As DataTable
@@ -65,7 +65,7 @@ Public Class dNPAIntMaster
                     "  order by applydate"
             Return OpenDataTable(strSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNPAIntReceiveOnMaster", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNPAIntReceiveOnMaster", gModuleName, True)
         End Try
     End Function
 #End Region
@@ -104,7 +104,7 @@ Public Class dNPAParameter
             End If
             Return OpenDataTable(strSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -112,7 +112,7 @@ Public Class dNPAParameter
         Try
             Return UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     Public Function GetNpaTypeList() As DataTable
@@ -124,7 +124,7 @@ Public Class dNPAParameter
             Return Me.GetRecord(, , strSql)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNpaTypeList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNpaTypeList", gModuleName, True)
         End Try
     End Function
     Public Function GetNewCode() As Short
@@ -146,7 +146,7 @@ Public Class dNPAParameter
                 GetNewCode = IIf(IsDBNull(rsTemp.Rows(0)("MaxCode")), 0, rsTemp.Rows(0)("MaxCode")) + 1
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNewCode", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNewCode", gModuleName, True)
         End Try
     End Function
     Public Function getNextAuto() As Integer
@@ -167,7 +167,7 @@ Public Class dNPAParameter
 
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "getNextAuto", gModuleName, True)
+            Throw LANVOVEXError(ex, "getNextAuto", gModuleName, True)
         End Try
     End Function
 #End Region
@@ -199,7 +199,7 @@ Public Class dNPAProvisionMaster
             End If
             Return OpenDataTable(strSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -207,7 +207,7 @@ Public Class dNPAProvisionMaster
         Try
             Return UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -254,7 +254,7 @@ Public Class dNPAProvisionMaster
                 getPrevProvisionAuto = 0
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "getPrevProvisionAuto", gModuleName, True)
+            Throw LANVOVEXError(ex, "getPrevProvisionAuto", gModuleName, True)
         End Try
     End Function
     Public Function getNextAuto() As Integer
@@ -274,7 +274,7 @@ Public Class dNPAProvisionMaster
 
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "getNextAuto", gModuleName, True)
+            Throw LANVOVEXError(ex, "getNextAuto", gModuleName, True)
         End Try
     End Function
 
@@ -308,7 +308,7 @@ Public Class dNPAReasion
             End If
             Return OpenDataTable(strSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -316,7 +316,7 @@ Public Class dNPAReasion
         Try
             Return UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 

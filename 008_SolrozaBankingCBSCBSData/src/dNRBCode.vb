@@ -30,7 +30,7 @@ Public Class dNRBCode
             End If
             Return OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -52,7 +52,7 @@ Public Class dNRBCode
             Return UpdateDataTable(rs, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -68,7 +68,7 @@ Public Class dNRBCode
             tblAutoNo = OpenDataTable(sqlQuery, TableName, True)
             GetAutoNo = IIf(IsDBNull(tblAutoNo.Rows(0).Item("ID")), 0, tblAutoNo.Rows(0).Item("ID")) + 1
         Catch ex As Exception
-            Throw VSTLError(ex, "AutoNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "AutoNo", gModuleName, True)
         End Try
     End Function
 
@@ -78,7 +78,7 @@ Public Class dNRBCode
             sqlQuery = "select Id,code,Descr,NPR from NRBCodeMst "
             Return OpenDataTable(sqlQuery, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 #End Region

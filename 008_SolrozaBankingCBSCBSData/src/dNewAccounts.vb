@@ -18,9 +18,9 @@ Public Class dNewAccounts
             End If
             GetRecord = OpenDataTable(sSQL, TableName, True)
         Catch ex As Exception
-            ' Errors are passed through VSTLError with the method and module name and rethrown,
+            ' Errors are passed through LANVOVEXError with the method and module name and rethrown,
             ' never swallowed.
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -28,7 +28,7 @@ Public Class dNewAccounts
         Try
             Return Me.UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     Public Function GetList(ByRef intListOpt As EnumClass.myListOptions, Optional BranchCode As Integer = 0, Optional BaseType As Int16 = 0) As DataTable
@@ -80,7 +80,7 @@ Public Class dNewAccounts
                 Return Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
     ' use this function to get the account list from Accountdirectory table. ( table which is non cumulative)
@@ -113,7 +113,7 @@ Public Class dNewAccounts
             Dim rs As DataTable = Me.OpenDataTable(SQL, TableName, True)
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDirectory", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetDirectory", gModuleName, True)
         End Try
     End Function
 
@@ -137,7 +137,7 @@ Public Class dNewAccounts
             Return rs1
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ExcessBalanceList", gModuleName, True)
+            Throw LANVOVEXError(ex, "ExcessBalanceList", gModuleName, True)
         End Try
     End Function
     Function CheckAccountForSameCustomerAndAccountType(ByVal CustomerNumber As Integer, ByVal AccountType As Int16, ByVal BranchCode As Integer) As Boolean
@@ -158,7 +158,7 @@ Public Class dNewAccounts
                 rs = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckAccountForSameCustomerAndAccountType", gModuleName, True)
+            Throw LANVOVEXError(ex, "CheckAccountForSameCustomerAndAccountType", gModuleName, True)
         End Try
 
     End Function
@@ -180,7 +180,7 @@ Public Class dNewAccounts
                 Return ""
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOnlyAcName", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetOnlyAcName", gModuleName, True)
         End Try
     End Function
 End Class

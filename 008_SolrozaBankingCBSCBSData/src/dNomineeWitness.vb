@@ -15,7 +15,7 @@ Public Class dNomineeWitness
             End If
             GetRecord = OpenDataTable(lgSQL, TableName)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetRecord", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -34,7 +34,7 @@ Public Class dNomineeWitness
             Next
             InsertUpdateRecord = UpdateDataTable(rs)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -49,7 +49,7 @@ Public Class dNomineeWitness
 
             GetList = OpenDataTable(lgSQL, TableName)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetList", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -62,7 +62,7 @@ Public Class dNomineeWitness
 
             RemoveContents = True
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "RemoveContents", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "RemoveContents", gModuleName)
         End Try
     End Function
 
@@ -72,7 +72,7 @@ Public Class dNomineeWitness
             ExecuteQuery(lgsql)
             DeleteRecord = True
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "DeleteRecord", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "DeleteRecord", gModuleName)
         End Try
     End Function
 
@@ -89,7 +89,7 @@ Public Class dNomineeWitness
                 GetNextNomineeWitnessAuto = 0
             End If
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetNextNomineeWitnessAuto", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetNextNomineeWitnessAuto", gModuleName)
         Finally
             ds = Nothing
         End Try

@@ -20,7 +20,7 @@ Public Class dNominees
             End If
             GetRecord = OpenDataTable(lgSQL, TableName)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetRecord", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -49,7 +49,7 @@ Public Class dNominees
             Next
             InsertUpdateRecord = UpdateDataTable(rs)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -77,7 +77,7 @@ Public Class dNominees
                 End If
             End If
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetList", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -105,7 +105,7 @@ Public Class dNominees
                 End If
             End If
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetListforAutho", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetListforAutho", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -119,7 +119,7 @@ Public Class dNominees
 
             RemoveContents = True
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "RemoveContents", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "RemoveContents", gModuleName)
         End Try
     End Function
     Public Function DeleteRecord(ByVal pBranchCode As Integer, ByVal lgAuto As Integer) As Boolean
@@ -128,7 +128,7 @@ Public Class dNominees
             ExecuteQuery(lgsql)
             DeleteRecord = True
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "DeleteRecord", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "DeleteRecord", gModuleName)
         End Try
     End Function
     Public Function GetNomineeListRsForPassBook(ByVal dblStAcno As Double, ByVal dblEdAcno As Double, ByVal intStDepNo As Short, ByVal intEdDepNo As Short) As DataTable
@@ -139,7 +139,7 @@ Public Class dNominees
                                   " from Nominees where acno Between " & dblStAcno & " And " & dblEdAcno & " And DepositNumber Between " & intStDepNo & " And " & intEdDepNo & " "
             GetNomineeListRsForPassBook = OpenDataTable(lgSQL, TableName)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetNomineeListRsForPassBook", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetNomineeListRsForPassBook", gModuleName)
         End Try
     End Function
     Public Function GetNextNomineeAuto(ByVal BranchID As Integer) As Integer
@@ -155,7 +155,7 @@ Public Class dNominees
                 GetNextNomineeAuto = 0
             End If
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetNextNomineeAuto", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetNextNomineeAuto", gModuleName)
         Finally
             ds = Nothing
         End Try
@@ -165,7 +165,7 @@ Public Class dNominees
             Dim lgSQL As String = "Select " & dbHelper.GetFieldNames(TableName) & " from Nominees where AcNo=" & pAcNo
             GetListOfAllFieldsForAccount = OpenDataTable(lgSQL, TableName)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetListAllFields", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetListAllFields", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -180,7 +180,7 @@ Public Class dNominees
             Dim dt As DataTable = OpenDataTable(lgSql, "IBNominees")
             Return dt
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetIBNominees", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetIBNominees", gModuleName)
         End Try
     End Function
     Public Function SaveIBNominees(ByVal pAcNo As Long, ByVal dt As DataTable) As Boolean
@@ -200,7 +200,7 @@ Public Class dNominees
             End If
             Return True
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "SaveIBNominees", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "SaveIBNominees", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -273,7 +273,7 @@ Public Class dNominees
             End If
             Return True
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "SaveIBNominees", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "SaveIBNominees", gModuleName)
         End Try
     End Function
     Public Function GetListIBNominationChange(ByVal pBranchCode As Integer) As DataTable
@@ -288,7 +288,7 @@ Public Class dNominees
             strSql.Append(" group by ibn.BranchCode,ibn.Acno,a.Name")
             Return OpenDataTable(strSql.ToString)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetListIBNominationChange", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetListIBNominationChange", gModuleName)
         End Try
     End Function
 End Class

@@ -23,7 +23,7 @@ Public Class dNpaAcMaster
             End If
             GetRecord = OpenDataTable(sSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -32,7 +32,7 @@ Public Class dNpaAcMaster
         Try
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -47,7 +47,7 @@ Public Class dNpaAcMaster
             ' handed out is 1. A maximum of 41 gives 42. An empty result set also returns 0.
             If rsTemp.Rows.Count > 0 Then getNextAuto = IIf(IsDBNull(rsTemp.Rows(0).Item("maxno")), 0, rsTemp.Rows(0).Item("maxno")) + 1 Else getNextAuto = 0
         Catch ex As Exception
-            Throw VSTLError(ex, "getNextAuto", gModuleName, True)
+            Throw LANVOVEXError(ex, "getNextAuto", gModuleName, True)
         End Try
     End Function
 
@@ -63,7 +63,7 @@ Public Class dNpaAcMaster
             ' matching row is used.
             If rsTemp.Rows.Count > 0 Then GetAutoNo = IIf(IsDBNull(rsTemp.Rows(0).Item("auto")), 0, rsTemp.Rows(0).Item("auto")) Else GetAutoNo = 0
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAutoNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAutoNo", gModuleName, True)
         End Try
     End Function
 

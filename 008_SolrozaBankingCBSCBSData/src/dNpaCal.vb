@@ -2,7 +2,7 @@ Imports System.Text
 Imports Solroza.Banking.CBS.Enums
 ''' <summary>
 ''' Builds NPA queries as SQL text for SQL Server or Oracle according to DBType. Every failure
-''' is rethrown through VSTLError with the method name and gModuleName.
+''' is rethrown through LANVOVEXError with the method name and gModuleName.
 ''' </summary>
 Public Class dNpaCal
 	Inherits DataCommon
@@ -30,7 +30,7 @@ Public Class dNpaCal
 
 		Catch excp As Exception
 
-			Throw VSTLError(excp, "GetLDRecordSet", gModuleName, True)
+			Throw LANVOVEXError(excp, "GetLDRecordSet", gModuleName, True)
 		End Try
 	End Function
 	Public Function GetNpaReasionList(ByRef intBaseType As EnumClass.myListOptions) As DataTable
@@ -46,7 +46,7 @@ Public Class dNpaCal
 			Dim rsTmp As DataTable = OpenDataTable(strSQL, "", True)
 			Return rsTmp
 		Catch excp As Exception
-			Throw VSTLError(excp, "GetNpaReasionList", gModuleName, True)
+			Throw LANVOVEXError(excp, "GetNpaReasionList", gModuleName, True)
 		End Try
 	End Function
 	Public Function GetNpaCodeList(ByRef intBaseType As EnumClass.myListOptions) As DataTable
@@ -62,7 +62,7 @@ Public Class dNpaCal
 			Dim rsTmp As DataTable = OpenDataTable(strSQL, "", True)
 			Return rsTmp
 		Catch excp As Exception
-			Throw VSTLError(excp, "GetNpaCodeList", gModuleName, True)
+			Throw LANVOVEXError(excp, "GetNpaCodeList", gModuleName, True)
 		End Try
 	End Function
 	Public Function GetAccountDetail(AcType As Short, ByVal StAcno As Double, ByVal EndAcno As Double) As DataTable
@@ -133,7 +133,7 @@ Public Class dNpaCal
 			strSQL = strSQL & " order by am.acno"
 			Return OpenDataTable(strSQL, "AccountMaster", True)
 		Catch excp As Exception
-			Throw VSTLError(excp, "GetAccountDetail", gModuleName, True)
+			Throw LANVOVEXError(excp, "GetAccountDetail", gModuleName, True)
 		End Try
 	End Function
 	'Optimized for the closing procedure of Npa and Classification
@@ -201,7 +201,7 @@ Public Class dNpaCal
 			strSQL = strSQL & " order by am.acno"
 			Return OpenDataTable(strSQL, "AccountMaster", True)
 		Catch excp As Exception
-			Throw VSTLError(excp, "GetAccountDetailProjection", gModuleName, True)
+			Throw LANVOVEXError(excp, "GetAccountDetailProjection", gModuleName, True)
 		End Try
 	End Function
 	Public Function CheckNpaAcRecovery() As DataTable
@@ -213,7 +213,7 @@ Public Class dNpaCal
 			"and crdr < 4 and type < 26 and basetype in(4,5) and IsNull(status,0) =0 and authorised =1 "
 			Return OpenDataTable(strSQL, TableName, True)
 		Catch excp As Exception
-			Throw VSTLError(excp, "CheckNpaAcRecovery", gModuleName, True)
+			Throw LANVOVEXError(excp, "CheckNpaAcRecovery", gModuleName, True)
 		End Try
 	End Function
 	Public Function GetNpaAlertRs(ByRef StAcno As Double, ByRef EndAcno As Double) As DataTable
@@ -236,7 +236,7 @@ Public Class dNpaCal
 
 			Return OpenDataTable(strSQL & " order by am.acno ", "", True)
 		Catch excp As Exception
-			Throw VSTLError(excp, "GetNpaAlertRs", gModuleName, True)
+			Throw LANVOVEXError(excp, "GetNpaAlertRs", gModuleName, True)
 		End Try
 	End Function
 
@@ -254,7 +254,7 @@ Public Class dNpaCal
 			" And a.Acno = 0 "
 			Return OpenDataTable(strSQL & " order by am.acno ", "", True)
 		Catch excp As Exception
-			Throw VSTLError(excp, "GetNpaAlertRecord", gModuleName, True)
+			Throw LANVOVEXError(excp, "GetNpaAlertRecord", gModuleName, True)
 		End Try
 	End Function
 
@@ -275,7 +275,7 @@ Public Class dNpaCal
 			End If
 			Return OpenDataTable(strsql, TableName, True)
 		Catch excp As Exception
-			Throw VSTLError(excp, "IntReceiveCheck", gModuleName, True)
+			Throw LANVOVEXError(excp, "IntReceiveCheck", gModuleName, True)
 		End Try
 	End Function
 	Public Function GetCustomerOtherNpaAcCount(ByRef AcNo As Double) As Short
@@ -288,7 +288,7 @@ Public Class dNpaCal
 			rsTmp = OpenDataTable(strSql, TableName, True)
 			Return rsTmp.Rows(0).Item("acCount")
 		Catch excp As Exception
-			Throw VSTLError(excp, "GetCustomerOtherNpaAcCount", gModuleName, True)
+			Throw LANVOVEXError(excp, "GetCustomerOtherNpaAcCount", gModuleName, True)
 		End Try
 	End Function
 
@@ -385,7 +385,7 @@ Public Class dNpaCal
 			ExecuteQuery(strSQL, True, 180)
 			Return True
 		Catch excp As Exception
-			Throw VSTLError(excp, "UpdateNPACodeWithNew", gModuleName, True)
+			Throw LANVOVEXError(excp, "UpdateNPACodeWithNew", gModuleName, True)
 		End Try
 	End Function
 	'Changes dated 04/02/2010
@@ -427,7 +427,7 @@ Public Class dNpaCal
 			Return OpenDataTable(strSQL, "GetCustAcForNPAProvsion", True)
 
 		Catch excp As Exception
-			Throw VSTLError(excp, "GetCustAcForNPAProvision", gModuleName, True)
+			Throw LANVOVEXError(excp, "GetCustAcForNPAProvision", gModuleName, True)
 		End Try
 	End Function
 	Public Function ReverseStatusInNPA_Mst_Prov(ByVal pAcno As Double, ByVal pAcNPACode As Integer, ByVal pWorkingDate As Date, ByVal pIndicator As Integer, ByVal pblnFromCustOthAc As Boolean) As Boolean
@@ -457,7 +457,7 @@ Public Class dNpaCal
 
 			Return OpenDataTable(strSQL, "NPAProvDetails", True)
 		Catch excp As Exception
-			Throw VSTLError(excp, "GetDetailsToGenProvVouchers", gModuleName, True)
+			Throw LANVOVEXError(excp, "GetDetailsToGenProvVouchers", gModuleName, True)
 		End Try
 	End Function
 	'Changes dated 01/02/2010, purpose to edit the voucher by Backdate.
@@ -483,7 +483,7 @@ Public Class dNpaCal
 			Return True
 
 		Catch excp As Exception
-			Throw VSTLError(excp, "UpdateStatusWhileProvVchGen", gModuleName, True)
+			Throw LANVOVEXError(excp, "UpdateStatusWhileProvVchGen", gModuleName, True)
 		End Try
 	End Function
 	'Changes dated 18/02/2010
@@ -533,7 +533,7 @@ Public Class dNpaCal
 			Return True
 		Catch excp As Exception
 
-			Throw VSTLError(excp, "UpdateMaxCustNPACode", gModuleName, True)
+			Throw LANVOVEXError(excp, "UpdateMaxCustNPACode", gModuleName, True)
 		End Try
 	End Function
 
@@ -558,7 +558,7 @@ Public Class dNpaCal
 			End If
 
 		Catch excp As Exception
-			Throw VSTLError(excp, "GetTotalSecurityAmount", gModuleName, True)
+			Throw LANVOVEXError(excp, "GetTotalSecurityAmount", gModuleName, True)
 		End Try
 		Return dblSecurityAmt
 	End Function
@@ -582,7 +582,7 @@ Public Class dNpaCal
 				Return objScalar
 			End If
 		Catch excp As Exception
-			Throw VSTLError(excp, "GetNPAProvisionAcType", gModuleName, True)
+			Throw LANVOVEXError(excp, "GetNPAProvisionAcType", gModuleName, True)
 		End Try
 	End Function
 	'Change Date: 11/02/2010 Purpose:Updation of Npaacno in provision table
@@ -593,7 +593,7 @@ Public Class dNpaCal
 			strSQL = "Update iNPAAcMaster set  NPAAccount =" & dblNPAAcno & " where acno =" & dblAcno & " and status <> 9"
 			ExecuteQuery(strSQL, True, 180)
 		Catch excp As Exception
-			Throw VSTLError(excp, "UpdateNPAAcno", gModuleName, True)
+			Throw LANVOVEXError(excp, "UpdateNPAAcno", gModuleName, True)
 		End Try
 	End Sub
 
@@ -614,7 +614,7 @@ Public Class dNpaCal
 				Return objScalar
 			End If
 		Catch excp As Exception
-			Throw VSTLError(excp, "GetNPAAcno", gModuleName, True)
+			Throw LANVOVEXError(excp, "GetNPAAcno", gModuleName, True)
 		End Try
 	End Function
 	'Change Date: 11/02/2010 Purpose: Updation of provision in Accountmaster Table
@@ -630,7 +630,7 @@ Public Class dNpaCal
 			End If
 			ExecuteQuery(strSQL, True, 180)
 		Catch excp As Exception
-			Throw VSTLError(excp, "UpdateProvisionAmt", gModuleName, True)
+			Throw LANVOVEXError(excp, "UpdateProvisionAmt", gModuleName, True)
 		End Try
 	End Sub
 	Public Function IsAcCrDrTrn(ByVal dblacno As Double) As Long
@@ -647,7 +647,7 @@ Public Class dNpaCal
 				Return objScalar
 			End If
 		Catch excp As Exception
-			Throw VSTLError(excp, "UpdateProvisionAmt", gModuleName, True)
+			Throw LANVOVEXError(excp, "UpdateProvisionAmt", gModuleName, True)
 		End Try
 	End Function
 
@@ -678,7 +678,7 @@ Public Class dNpaCal
 				Return False
 			End If
 		Catch excp As Exception
-			Throw VSTLError(excp, "GetNPAProvisionAcType", gModuleName, True)
+			Throw LANVOVEXError(excp, "GetNPAProvisionAcType", gModuleName, True)
 		End Try
 	End Function
 	'Change: 06/04/2010 Purpose: to get the access principle
@@ -698,7 +698,7 @@ Public Class dNpaCal
 			End If
 			Return objScalar
 		Catch excp As Exception
-			Throw VSTLError(excp, "GetAccessPrinciple", gModuleName, True)
+			Throw LANVOVEXError(excp, "GetAccessPrinciple", gModuleName, True)
 		Finally
 			objScalar = Nothing
 		End Try
@@ -723,7 +723,7 @@ Public Class dNpaCal
 				Return Nothing
 			End If
 		Catch excp As Exception
-			Throw VSTLError(excp, "getLastInstPaidDate", gModuleName, True)
+			Throw LANVOVEXError(excp, "getLastInstPaidDate", gModuleName, True)
 		Finally
 			strSQL = Nothing
 		End Try
@@ -743,7 +743,7 @@ Public Class dNpaCal
 					 " and i.npanature = 1 and " & GetIsNullForSQL() & "(i.status,0)<>9 and i.togeneratevoucher=1 order by i.acno,i.isreversed,i.npanature "
 			Return OpenDataTable(strSQL, "NPAClaimDetails", True)
 		Catch excp As Exception
-			Throw VSTLError(excp, "GetDetailsToGenClaimVouchers", gModuleName, True)
+			Throw LANVOVEXError(excp, "GetDetailsToGenClaimVouchers", gModuleName, True)
 		End Try
 	End Function
 	Public Function GetMaxNPACode(ByVal lngCustno As Long) As Integer
@@ -766,7 +766,7 @@ Public Class dNpaCal
 				Return CType(objScalar, Integer)
 			End If
 		Catch excp As Exception
-			Throw VSTLError(excp, "GetMaxNPACode", gModuleName, True)
+			Throw LANVOVEXError(excp, "GetMaxNPACode", gModuleName, True)
 		End Try
 	End Function
 	Public Function getListForNPAMovement(ByVal dtCalcDate As Date) As DataTable
@@ -777,7 +777,7 @@ Public Class dNpaCal
 			strSQL = "select a.CustomerNumber,ip.branchcode,ip.acno,ip.npacode,a.currencycode from inpaacmaster ip inner join accounts a on ip.Acno =a.acno  where dateofcal ='" & GetDateStringForSQL(dtCalcDate, False) & "' and isnull(IsFromMovement,0) =1 and ip.status =2 and ip.npacode <=2"
 			Return OpenDataTable(strSQL, "", True)
 		Catch excp As Exception
-			Throw VSTLError(excp, "getListForNPAMovement", gModuleName, True)
+			Throw LANVOVEXError(excp, "getListForNPAMovement", gModuleName, True)
 		End Try
 	End Function
 
@@ -790,7 +790,7 @@ Public Class dNpaCal
 			strSQL = "select a.CustomerNumber,ip.branchcode,ip.acno,ip.npacode,a.currencycode from inpaacmaster ip inner join accounts a on ip.Acno =a.acno  where dateofcal ='" & GetDateStringForSQL(dtCalcDate, False) & "' and isnull(IsFromMovement,0) =0 and ip.status =1 "
 			Return OpenDataTable(strSQL, "", True)
 		Catch excp As Exception
-			Throw VSTLError(excp, "getListForNPAMovement", gModuleName, True)
+			Throw LANVOVEXError(excp, "getListForNPAMovement", gModuleName, True)
 		End Try
 	End Function
 
@@ -802,7 +802,7 @@ Public Class dNpaCal
 			' last calculated on dtworkingdate receive the code.
 			ExecuteQuery("update accountmaster set npacode = " & bytNPACode & " where acno in(Select acno from accounts where customernumber =" & lngCustno & ") and " & GetIsNullForSQL() & "(status,0) <> 9 and processover =1  and lastnpacaldate = '" & GetDateStringForSQL(dtworkingdate, False) & "'", True, 180)
 		Catch excp As Exception
-			Throw VSTLError(excp, "UpdateMaxNPACodeForCustAccounts", gModuleName, True)
+			Throw LANVOVEXError(excp, "UpdateMaxNPACodeForCustAccounts", gModuleName, True)
 		End Try
 	End Sub
 
@@ -811,7 +811,7 @@ Public Class dNpaCal
 		Try
 			ExecuteQuery("update accountmaster set npacode = " & bytNPACode & " where acno =" & dblAcno, True, 180)
 		Catch excp As Exception
-			Throw VSTLError(excp, "UpdateMaxNPACodeForCustAccounts", gModuleName, True)
+			Throw LANVOVEXError(excp, "UpdateMaxNPACodeForCustAccounts", gModuleName, True)
 		End Try
 	End Sub
 

@@ -23,7 +23,7 @@ Public Class dOCCBankMaster
 
         Try
             ' An empty or whitespace-only sQuery selects the default lookup by BankCode. A Nothing
-            ' sQuery throws at Trim, and that error is rethrown through VSTLError.
+            ' sQuery throws at Trim, and that error is rethrown through LANVOVEXError.
             If sQuery.Trim = "" Then
                 sQuery = "SELECT " & GetFieldNames(TableName) & _
                          " FROM OCCBankMaster WHERE BankCode = " & BankCode
@@ -32,7 +32,7 @@ Public Class dOCCBankMaster
             Return OpenDataTable(sQuery, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -51,7 +51,7 @@ Public Class dOCCBankMaster
             ' UpdateDataTable.
             Return UpdateDataTable(dt, True)
         Catch myError As Exception
-            Throw VSTLError(myError, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(myError, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 #End Region
@@ -91,7 +91,7 @@ Public Class dOCCBankMaster
             Return OpenDataTable(sSQLStr, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 

@@ -39,7 +39,7 @@ Public Class dOCCOBCIntCalc
         Try
             Return Nothing
         Catch myError As Exception
-            Throw VSTLError(myError, "GetRecForDate", gModuleName, True)
+            Throw LANVOVEXError(myError, "GetRecForDate", gModuleName, True)
         End Try
     End Function
 
@@ -53,7 +53,7 @@ Public Class dOCCOBCIntCalc
         Try
             Return 0
         Catch myError As Exception
-            Throw VSTLError(myError, "FindIntApplInPrd", gModuleName, True)
+            Throw LANVOVEXError(myError, "FindIntApplInPrd", gModuleName, True)
         End Try
     End Function
 
@@ -101,11 +101,11 @@ Public Class dOCCOBCIntCalc
                 Return 0
             End If
             ' Assigning to the function name sets the return value. A DBNull IntRate cannot
-            ' convert to Double, so it throws and is rethrown through VSTLError.
+            ' convert to Double, so it throws and is rethrown through LANVOVEXError.
             FindIntRateForDt = rs.Rows(0).Item("IntRate")
 
         Catch myError As Exception
-            Throw VSTLError(myError, "FindIntRateForDt", gModuleName, True)
+            Throw LANVOVEXError(myError, "FindIntRateForDt", gModuleName, True)
         End Try
     End Function
 
@@ -134,7 +134,7 @@ Public Class dOCCOBCIntCalc
             Return rs
 
         Catch myError As Exception
-            Throw VSTLError(myError, "FindIntRateInPrd", gModuleName, True)
+            Throw LANVOVEXError(myError, "FindIntRateInPrd", gModuleName, True)
         End Try
     End Function
 
@@ -167,7 +167,7 @@ Public Class dOCCOBCIntCalc
             Return rs
 
         Catch myError As Exception
-            Throw VSTLError(myError, "fFindBillsInPrd", gModuleName, True)
+            Throw LANVOVEXError(myError, "fFindBillsInPrd", gModuleName, True)
         End Try
 
     End Function
@@ -196,7 +196,7 @@ Public Class dOCCOBCIntCalc
             Return rs
 
         Catch myError As Exception
-            Throw VSTLError(myError, "fFindBillsForDay", gModuleName, True)
+            Throw LANVOVEXError(myError, "fFindBillsForDay", gModuleName, True)
         End Try
 
 
@@ -226,7 +226,7 @@ Public Class dOCCOBCIntCalc
             Return rs
 
         Catch myError As Exception
-            Throw VSTLError(myError, "fFindBillsForBkDt", gModuleName, True)
+            Throw LANVOVEXError(myError, "fFindBillsForBkDt", gModuleName, True)
         End Try
     End Function
 
@@ -251,7 +251,7 @@ Public Class dOCCOBCIntCalc
             Return OpenDataTable(SqlStr, TableName, True)
 
         Catch myError As Exception
-            Throw VSTLError(myError, "fGetOCCRecToReverse", gModuleName, True)
+            Throw LANVOVEXError(myError, "fGetOCCRecToReverse", gModuleName, True)
         End Try
     End Function
 
@@ -275,7 +275,7 @@ Public Class dOCCOBCIntCalc
             Return OpenDataTable(SqlStr, TableName, True)
 
         Catch myError As Exception
-            Throw VSTLError(myError, "fGetOBCRecToReverse", gModuleName, True)
+            Throw LANVOVEXError(myError, "fGetOBCRecToReverse", gModuleName, True)
         End Try
     End Function
 #End Region
@@ -293,7 +293,7 @@ Public Class dOCCOBCIntCalc
             Return UpdateDataTable(rs, True)
 
         Catch myError As Exception
-            Throw VSTLError(myError, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(myError, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -339,7 +339,7 @@ Public Class dOCCOBCIntRate
                          " and (" & GetIsNullForSQL() & "(status,0) <> 9 " & _
                          " or status is null ) "
                 ' pWrkDate caps the effective date. CDate throws on a value it cannot convert,
-                ' and the error is rethrown through VSTLError.
+                ' and the error is rethrown through LANVOVEXError.
                 If Not IsNothing(pWrkDate) Then
                     SQLSTR = SQLSTR & " and EffectiveDate <= '" & _
                             GetDateStringForSQL(CDate(pWrkDate), False) & "' "
@@ -364,7 +364,7 @@ Public Class dOCCOBCIntRate
             rs1 = OpenDataTable(SqlStr, TableName, True)
 
         Catch myError As Exception
-            Throw VSTLError(myError, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(myError, "GetRecord", gModuleName, True)
         End Try
         Return rs1
 
@@ -395,7 +395,7 @@ Public Class dOCCOBCIntRate
             Return rs
 
         Catch myError As Exception
-            Throw VSTLError(myError, "GetRecordOnAuto", gModuleName, True)
+            Throw LANVOVEXError(myError, "GetRecordOnAuto", gModuleName, True)
         End Try
     End Function
 
@@ -425,7 +425,7 @@ Public Class dOCCOBCIntRate
             rs = OpenDataTable(SqlStr, TableName, True)
             Return rs
         Catch myError As Exception
-            Throw VSTLError(myError, "GetRecordOnDate", gModuleName, True)
+            Throw LANVOVEXError(myError, "GetRecordOnDate", gModuleName, True)
         End Try
     End Function
 
@@ -460,7 +460,7 @@ Public Class dOCCOBCIntRate
             InsertUpdateRecord = UpdateDataTable(rs, True)
 
         Catch myError As Exception
-            Throw VSTLError(myError, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(myError, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -543,7 +543,7 @@ Public Class dOCCOBCReceive
             Return rs
 
         Catch myError As Exception
-            Throw VSTLError(myError, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(myError, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -570,7 +570,7 @@ Public Class dOCCOBCReceive
             Return rs
 
         Catch myError As Exception
-            Throw VSTLError(myError, "GetList", gModuleName, True)
+            Throw LANVOVEXError(myError, "GetList", gModuleName, True)
         End Try
     End Function
 
@@ -593,7 +593,7 @@ Public Class dOCCOBCReceive
             Return UpdateDataTable(rs, True)
 
         Catch myError As Exception
-            Throw VSTLError(myError, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(myError, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -610,7 +610,7 @@ Public Class dOCCOBCReceive
             Return GetNextBatchNumber(vcBatchNoBranchTable, pBranchCode, vcRunningNoCode)
 
         Catch myError As Exception
-            Throw VSTLError(myError, "fGetBatchNumber", gModuleName, True)
+            Throw LANVOVEXError(myError, "fGetBatchNumber", gModuleName, True)
         End Try
     End Function
 
@@ -670,7 +670,7 @@ Public Class dOCCOBCReceive
             rs = Nothing
 
         Catch myError As Exception
-            Throw VSTLError(myError, "SetNextBatchNumber", gModuleName, True)
+            Throw LANVOVEXError(myError, "SetNextBatchNumber", gModuleName, True)
         End Try
     End Function
 
@@ -709,7 +709,7 @@ Public Class dOCCOBCReceive
             Return rs
 
         Catch myError As Exception
-            Throw VSTLError(myError, "fGetRecsForRealisation", gModuleName, True)
+            Throw LANVOVEXError(myError, "fGetRecsForRealisation", gModuleName, True)
         End Try
     End Function
 
@@ -774,7 +774,7 @@ Public Class dOCCOBCReceive
             End If
 
         Catch myError As Exception
-            Throw VSTLError(myError, "GetUnAuthoList", gModuleName, True)
+            Throw LANVOVEXError(myError, "GetUnAuthoList", gModuleName, True)
         End Try
     End Function
 

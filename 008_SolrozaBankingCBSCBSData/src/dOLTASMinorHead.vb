@@ -17,7 +17,7 @@ Public Class dOLTASMinorHead
             End If
             Return OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     Public Function AutoNo() As Integer
@@ -39,7 +39,7 @@ Public Class dOLTASMinorHead
                 Return 1
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "AutoNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "AutoNo", gModuleName, True)
         Finally
             rs = Nothing
         End Try
@@ -48,7 +48,7 @@ Public Class dOLTASMinorHead
         Try
             Return UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     Public Function GetList(ByVal pOrder As Enums.EnumClass.myListOptions) As DataTable
@@ -72,7 +72,7 @@ Public Class dOLTASMinorHead
             GetList = OpenDataTable(sSql, TableName, True)
             DropTableExist(sDelTable, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 End Class

@@ -16,7 +16,7 @@ Public Class dOLTASPayNature
             End If
             Return OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     Public Function AutoNo() As Integer
@@ -36,7 +36,7 @@ Public Class dOLTASPayNature
                 Return 1
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "AutoNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "AutoNo", gModuleName, True)
         Finally
             rs = Nothing
         End Try
@@ -61,7 +61,7 @@ Public Class dOLTASPayNature
             ' There is no ORDER BY, so the database decides the row order.
             Return OpenDataTable("Select Code,Descr from OLTASPayNature", TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 End Class

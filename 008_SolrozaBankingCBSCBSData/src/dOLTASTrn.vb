@@ -27,7 +27,7 @@ Public Class dOLTASTrn
             Return OpenDataTable(lQuery, dt, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -54,7 +54,7 @@ Public Class dOLTASTrn
 
             Return UpdateDataTable(dt)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     Public Function GetRecordByDailyAuto(ByRef pDailyAuto As Integer, Optional ByRef sQuery As String = "", Optional ByVal dt As DataTable = Nothing) As DataTable
@@ -70,7 +70,7 @@ Public Class dOLTASTrn
             Return OpenDataTable(lQuery, dt, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByDailyAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByDailyAuto", gModuleName)
         End Try
     End Function
     Private Function GetNextChallano() As Integer
@@ -87,7 +87,7 @@ Public Class dOLTASTrn
             Return lNewChallanno
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextChallano", gModuleName)
+            Throw LANVOVEXError(ex, "GetNextChallano", gModuleName)
         End Try
     End Function
 
@@ -133,7 +133,7 @@ Public Class dOLTASTrn
             blndata = True
             Return pReport.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetGovtHORs", gModuleName)
+            Throw LANVOVEXError(ex, "GetGovtHORs", gModuleName)
         Finally
             If Not pTable Is Nothing Then
                 pTable.Clear()

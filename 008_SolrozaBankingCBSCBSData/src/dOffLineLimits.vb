@@ -40,7 +40,7 @@ Public Class dOffLineLimits
             Return rs
 
         Catch myError As Exception
-            Throw VSTLError(myError, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(myError, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -63,7 +63,7 @@ Public Class dOffLineLimits
             Return UpdateDataTable(rs, True)
 
         Catch myError As Exception
-            Throw VSTLError(myError, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(myError, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 

@@ -23,7 +23,7 @@ Public Class dOffLineTransactions
             End If
             Return OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
@@ -42,7 +42,7 @@ Public Class dOffLineTransactions
             Next
             Return UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     Public Function GetNextOffLineAuto(ByVal BranchID As Int32, ByVal TrnDate As Date) As Integer
@@ -62,7 +62,7 @@ Public Class dOffLineTransactions
                 Return 0
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextOffLineAuto", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNextOffLineAuto", gModuleName, True)
         End Try
     End Function
 
@@ -103,7 +103,7 @@ Public Class dOffLineTransactions
                 Return 0
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPendingTrnTotal", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetPendingTrnTotal", gModuleName, True)
         End Try
     End Function
 End Class

@@ -24,7 +24,7 @@ Public Class dOldSignPhoto
             Dim sSql As String = dbHelper.GetSelectQuery(TableName) & " WHERE AutoNo=" & pAutoNo
             GetRecord = OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -47,7 +47,7 @@ Public Class dOldSignPhoto
             Next dr
             'Save the Signature Image into Database
             InsertUpdateRecord = UpdateDataTable(dt, True)
-        Catch ex As Exception : Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+        Catch ex As Exception : Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -64,7 +64,7 @@ Public Class dOldSignPhoto
 
             GetListByCustNo = OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByCustNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListByCustNo", gModuleName, True)
         End Try
     End Function
 
@@ -79,7 +79,7 @@ Public Class dOldSignPhoto
 
             GetListByAcNoSignNo = OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByAcNoSignNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListByAcNoSignNo", gModuleName, True)
         End Try
     End Function
 
@@ -93,7 +93,7 @@ Public Class dOldSignPhoto
 
             GetListByUserID = OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByUserID", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListByUserID", gModuleName, True)
         End Try
     End Function
 
@@ -105,12 +105,12 @@ Public Class dOldSignPhoto
             sSql = "SELECT " & dbHelper.GetFieldNames(TableName, "a") & ",b.AlphaCode AS OprName,c.AlphaCode AS SprName"
             ' EmpCode is trimmed, upper-cased and has quotes doubled, and is compared with
             ' UPPER(EmpCode), so the match ignores case. A Nothing pEmpCode throws, and the error
-            ' is wrapped by VSTLError.
+            ' is wrapped by LANVOVEXError.
             sSql = sSql & " FROM OldSignPhoto a LEFT OUTER JOIN USERS b ON a.Operator=b.Code LEFT OUTER JOIN USERS c ON a.Supervisor=c.Code WHERE a.AcNo=" & pAcNo & " AND UPPER(a.EmpCode)='" & pEmpCode.Trim.ToUpper.Replace("'", "''") & "' ORDER BY a.AutoNo"
 
             GetListByAcNoEmpCode = OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByAcNoEmpCode", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListByAcNoEmpCode", gModuleName, True)
         End Try
     End Function
 

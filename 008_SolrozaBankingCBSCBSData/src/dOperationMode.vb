@@ -21,7 +21,7 @@ Public Class dOperationMode
             Return OpenDataTable(lQuery, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -31,7 +31,7 @@ Public Class dOperationMode
             Return UpdateDataTable(rs)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     Public Function GetJointList() As DataTable
@@ -44,7 +44,7 @@ Public Class dOperationMode
             Return pTable
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetJointList", gModuleName)
+            Throw LANVOVEXError(ex, "GetJointList", gModuleName)
         End Try
     End Function
     Public Function GetMinorList() As DataTable
@@ -57,7 +57,7 @@ Public Class dOperationMode
             Return pTable
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMinorList", gModuleName)
+            Throw LANVOVEXError(ex, "GetMinorList", gModuleName)
         End Try
     End Function
 

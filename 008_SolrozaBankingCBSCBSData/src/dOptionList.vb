@@ -21,7 +21,7 @@ Public Class dOptionList
             Return OpenDataTable(lQuery, TableName,True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -33,7 +33,7 @@ Public Class dOptionList
             Return OpenDataTable(lQuery, TableName,True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByProgID", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByProgID", gModuleName)
         End Try
     End Function
 
@@ -43,7 +43,7 @@ Public Class dOptionList
             Return UpdateDataTable(rs,true)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 

@@ -19,7 +19,7 @@ Public Class dOrganizationMaster
             Return OpenDataTable(sQuery, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -40,7 +40,7 @@ Public Class dOrganizationMaster
 			Return UpdateDataTable(dt)
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+			Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 		End Try
 	End Function
     Public Function GetNextOrgCode() As Integer
@@ -48,7 +48,7 @@ Public Class dOrganizationMaster
             Return GetNextCodeNo(TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextOrgCode", gModuleName)
+            Throw LANVOVEXError(ex, "GetNextOrgCode", gModuleName)
         End Try
     End Function
     Public Function GetList() As DataTable
@@ -60,7 +60,7 @@ Public Class dOrganizationMaster
             Return pTable
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 
@@ -86,7 +86,7 @@ Public Class dOrganizationMaster
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOrganizationFromDepartment", gModuleName)
+            Throw LANVOVEXError(ex, "GetOrganizationFromDepartment", gModuleName)
         End Try
     End Function
 End Class

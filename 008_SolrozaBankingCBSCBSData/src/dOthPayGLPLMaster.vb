@@ -21,7 +21,7 @@ Public Class dOthPayGLPLMaster
             Return OpenDataTable(lQuery, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function GetListForReport() As DataTable
@@ -33,7 +33,7 @@ Public Class dOthPayGLPLMaster
             Return OpenDataTable(lQuery, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForReport", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForReport", gModuleName)
         End Try
     End Function
     Public Function GetListOfAc() As DataTable
@@ -45,7 +45,7 @@ Public Class dOthPayGLPLMaster
             Return OpenDataTable(lQuery, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListOfAc", gModuleName)
+            Throw LANVOVEXError(ex, "GetListOfAc", gModuleName)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
@@ -54,7 +54,7 @@ Public Class dOthPayGLPLMaster
             Return UpdateDataTable(rs,True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -68,7 +68,7 @@ Public Class dOthPayGLPLMaster
             Return ptable
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 
@@ -80,7 +80,7 @@ Public Class dOthPayGLPLMaster
             lTable = OpenDataTable(lQuery, lTable)
             Return lTable
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForOthPattern", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForOthPattern", gModuleName)
         End Try
     End Function
     Public Function GetListForVendorMaster() As DataTable
@@ -95,7 +95,7 @@ Public Class dOthPayGLPLMaster
             lTable = OpenDataTable(lQuery, lTable)
             Return lTable
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForVendorMaster", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForVendorMaster", gModuleName)
         End Try
     End Function
 End Class

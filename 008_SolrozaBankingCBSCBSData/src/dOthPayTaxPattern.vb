@@ -22,7 +22,7 @@ Public Class dOthPayTaxPattern
         Catch ex As Exception
 
 
-            Throw basGen.VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetRecord", gModuleName, True)
 
         End Try
 
@@ -47,7 +47,7 @@ Public Class dOthPayTaxPattern
             bSuccess = UpdateDataTable(rs, True)
             Return bSuccess
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -64,7 +64,7 @@ Public Class dOthPayTaxPattern
                 Return rs
             End If
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetList", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetList", gModuleName, True)
         Finally
             rs = Nothing
         End Try
@@ -82,7 +82,7 @@ Public Class dOthPayTaxPattern
 
         Catch ex As Exception
 
-            Throw basGen.VSTLError(ex, "GetListForPatternNo", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetListForPatternNo", gModuleName, True)
 
         End Try
     End Function
@@ -106,7 +106,7 @@ Public Class dOthPayTaxPattern
             Return rs
         Catch ex As Exception
 
-            Throw basGen.VSTLError(ex, "GetRecordByConditional", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetRecordByConditional", gModuleName, True)
 
         End Try
     End Function
@@ -125,7 +125,7 @@ Public Class dOthPayTaxPattern
             Return rs
         Catch ex As Exception
 
-            Throw basGen.VSTLError(ex, "GetValidPatternList", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetValidPatternList", gModuleName, True)
 
         End Try
 
@@ -142,7 +142,7 @@ Public Class dOthPayTaxPattern
             Return rs
         Catch ex As Exception
 
-            Throw basGen.VSTLError(ex, "GetRsByPatternNo", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetRsByPatternNo", gModuleName, True)
 
         End Try
     End Function
@@ -165,7 +165,7 @@ Public Class dOthPayTaxPattern
             rs = OpenDataTable(sSql, TableName, True)
             Return rs
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetRecordForSTax", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetRecordForSTax", gModuleName, True)
         End Try
     End Function
 

@@ -22,7 +22,7 @@ Public Class dOtherBankEmpMaster
             Return OpenDataTable(pQuery, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -32,7 +32,7 @@ Public Class dOtherBankEmpMaster
             Return UpdateDataTable(dt)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -50,7 +50,7 @@ Public Class dOtherBankEmpMaster
             Return OpenDataTable(lQuery, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 
@@ -66,7 +66,7 @@ Public Class dOtherBankEmpMaster
             Return OpenDataTable(pQuery, HistoryTableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -77,7 +77,7 @@ Public Class dOtherBankEmpMaster
             Me.ExecuteQuery(pQuery, True)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveHistroy")
+            Throw LANVOVEXError(ex, "RemoveHistroy")
         Finally
 
         End Try

@@ -14,7 +14,7 @@ Public Class dOtherChgPattern
             GetRecord = OpenDataTable(lQuery, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -30,7 +30,7 @@ Public Class dOtherChgPattern
             Return UpdateDataTable(dt)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 

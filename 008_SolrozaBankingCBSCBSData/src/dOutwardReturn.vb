@@ -23,7 +23,7 @@ Public Class dOutwardReturn
             Return rs
         Catch ex As Exception
 
-            Throw basGen.VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
 
     End Function
@@ -40,7 +40,7 @@ Public Class dOutwardReturn
 
             Return bSuccess
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
 
         End Try
 

@@ -18,7 +18,7 @@ Public Class dPDCTransaction
                     " AND " & GetIsNullForSQL() & "(Status,0) <> 9 "
             dt = OpenDataTable(sSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
         Return dt
     End Function
@@ -48,7 +48,7 @@ Public Class dPDCTransaction
             fReturn = UpdateDataTable(dt)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 
         End Try
 
@@ -70,7 +70,7 @@ Public Class dPDCTransaction
                     GetIsNullForSQL() & "(a.Authorised,0)=0 "
             dt = OpenDataTable(sSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnauthorisedEntryList", gModuleName)
+            Throw LANVOVEXError(ex, "GetUnauthorisedEntryList", gModuleName)
         End Try
         Return dt
     End Function
@@ -90,7 +90,7 @@ Public Class dPDCTransaction
                    " and p.ClgType= " & pClgType & " and p.trntype= " & pTrnType & " order by p.auto "
             dt = OpenDataTable(sSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnauthorisedEntryList", gModuleName)
+            Throw LANVOVEXError(ex, "GetUnauthorisedEntryList", gModuleName)
         End Try
         Return dt
 
@@ -113,7 +113,7 @@ Public Class dPDCTransaction
                 MyNoOfRecord = 0
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetrecordForLotEntryChecking", gModuleName)
+            Throw LANVOVEXError(ex, "GetrecordForLotEntryChecking", gModuleName)
         End Try
         Return MyNoOfRecord
     End Function
@@ -130,7 +130,7 @@ Public Class dPDCTransaction
             sSQL = sSQL & " AND AcNo=" & pAcNo & " ORDER BY Auto "
             dt = OpenDataTable(sSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByAcNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetListByAcNo", gModuleName)
         End Try
         Return dt
 
@@ -154,7 +154,7 @@ Public Class dPDCTransactionDet
             sSQL = String.Format(sSQL, TableName, pAutoNo, pSrNo)
             dt = OpenDataTable(sSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
         Return dt
     End Function
@@ -197,7 +197,7 @@ Public Class dPDCTransactionDet
             Next
             fReturn = UpdateDataTable(dt)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
         Return fReturn
     End Function
@@ -211,7 +211,7 @@ Public Class dPDCTransactionDet
             sSQL = String.Format(sSQL, TableName, pAutoNo)
             dt = OpenDataTable(sSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
         Return dt
     End Function
@@ -229,7 +229,7 @@ Public Class dPDCTransactionDet
             If Not IsDBNull(obj) Then fReturn = CInt(obj)
             fReturn = fReturn + 1
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextSrNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetNextSrNo", gModuleName)
         End Try
 
         Return fReturn
@@ -243,7 +243,7 @@ Public Class dPDCTransactionDet
             sSQL = String.Format(sSQL, TableName, pAutoNo)
             dt = OpenDataTable(sSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForReturnMaring", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForReturnMaring", gModuleName)
         End Try
         Return dt
     End Function

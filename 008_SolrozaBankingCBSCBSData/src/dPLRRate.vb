@@ -47,7 +47,7 @@ Public Class dPLRRate
             Return tblPLR
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
 
         End Try
     End Function
@@ -57,7 +57,7 @@ Public Class dPLRRate
             Return UpdateDataTable(rs, True)
         Catch ex As Exception
 
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
 
         End Try
     End Function
@@ -77,7 +77,7 @@ Public Class dPLRRate
             rsCommon = OpenDataTable(strQuery, TableName, True)
             Return rsCommon
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByDateCondition", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByDateCondition", gModuleName, True)
         End Try
     End Function
 
@@ -114,7 +114,7 @@ Public Class dPLRRate
             Return OpenDataTable(strQuery, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
 
     End Function
@@ -152,7 +152,7 @@ Public Class dPLRRate
             Return OpenDataTable(strQuery, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 
@@ -197,7 +197,7 @@ Public Class dPLRRate
             Return rs
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthorisation", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForAuthorisation", gModuleName, True)
         End Try
 
     End Function
@@ -222,7 +222,7 @@ Public Class dPLRRate
             Return rsCommon
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCurrentValidPLRList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCurrentValidPLRList", gModuleName, True)
 
         End Try
     End Function
@@ -250,7 +250,7 @@ Public Class dPLRRate
             Return OpenDataTable(strQuery, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDescForPatternNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetDescForPatternNo", gModuleName, True)
         End Try
 
     End Function
@@ -273,7 +273,7 @@ Public Class dPLRRate
             Return OpenDataTable(strQuery, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAllRecordForPatternNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAllRecordForPatternNo", gModuleName, True)
         End Try
     End Function
 
@@ -295,7 +295,7 @@ Public Class dPLRRate
             Return OpenDataTable(strQuery, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAuthorisedRecordForPatternNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAuthorisedRecordForPatternNo", gModuleName, True)
         End Try
     End Function
 
@@ -318,7 +318,7 @@ Public Class dPLRRate
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckDuplicate", gModuleName, True)
+            Throw LANVOVEXError(ex, "CheckDuplicate", gModuleName, True)
 
         End Try
     End Function
@@ -341,7 +341,7 @@ Public Class dPLRRate
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckDuplicate", gModuleName, True)
+            Throw LANVOVEXError(ex, "CheckDuplicate", gModuleName, True)
 
         End Try
     End Function
@@ -362,7 +362,7 @@ Public Class dPLRRate
             Return OpenDataTable(strQuery, "", True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "getListforRateChange", gModuleName, True)
+            Throw LANVOVEXError(ex, "getListforRateChange", gModuleName, True)
         End Try
     End Function
 
@@ -380,7 +380,7 @@ Public Class dPLRRate
             Return OpenDataTable(strQuery, "", True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "getListforOnlyPLRRateChange", gModuleName, True)
+            Throw LANVOVEXError(ex, "getListforOnlyPLRRateChange", gModuleName, True)
         End Try
     End Function
 #End Region

@@ -33,7 +33,7 @@ Public Class dPMMaster
             Return OpenDataTable(sSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
 
     End Function
@@ -49,7 +49,7 @@ Public Class dPMMaster
             Return OpenDataTable(sSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByCustNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByCustNo", gModuleName, True)
         End Try
     End Function
     Public Function GetRecordByPMID(ByVal pCustNo As Integer, Optional ByRef sQuery As Object = Nothing) As DataTable
@@ -64,7 +64,7 @@ Public Class dPMMaster
             Return OpenDataTable(sSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByPMID", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByPMID", gModuleName, True)
         End Try
     End Function
 
@@ -87,7 +87,7 @@ Public Class dPMMaster
 
             Return UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -122,7 +122,7 @@ Public Class dPMMaster
             dt = OpenDataTable(sSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedEntryList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedEntryList", gModuleName, True)
         End Try
         Return dt
     End Function
@@ -140,7 +140,7 @@ Public Class dPMMaster
             Return OpenDataTable(sSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 

@@ -25,7 +25,7 @@ Public Class dPPFControl
             End If
             GetRecord = OpenDataTable(lsSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -40,7 +40,7 @@ Public Class dPPFControl
             End If
             InsertUpdateRecord = UpdateDataTable(rs, False)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 

@@ -21,7 +21,7 @@ Public Class dPPFMaster
             End If
             GetRecord = OpenDataTable(lsSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -30,7 +30,7 @@ Public Class dPPFMaster
         Try
             InsertUpdateRecord = UpdateDataTable(rs)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -44,7 +44,7 @@ Public Class dPPFMaster
             GetRecordsForYearEndProcess = OpenDataTable(sqlstr, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordsForYearEndProcess", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordsForYearEndProcess", gModuleName)
         End Try
     End Function
 #End Region

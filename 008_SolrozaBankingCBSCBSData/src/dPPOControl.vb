@@ -14,14 +14,14 @@ Public Class dPPOControl
             End If
             GetRecord = OpenDataTable(lsSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
         Try
             InsertUpdateRecord = UpdateDataTable(rs)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     Public Function GetAutoNo() As Integer
@@ -34,7 +34,7 @@ Public Class dPPOControl
             rsRet = OpenDataTable(sqlstr, TableName)
             GetAutoNo = Val(rsRet.Rows(0).Item("Code"))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAutoNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetAutoNo", gModuleName)
         End Try
     End Function
     Public Function GetList() As DataTable
@@ -43,7 +43,7 @@ Public Class dPPOControl
                                    GetIsNullForSQL() & "(status,0) = 1"
             GetList = OpenDataTable(sqlstr, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 
@@ -57,7 +57,7 @@ Public Class dPPOControl
 
             DeleteRecord = True
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteRecord", gModuleName)
+            Throw LANVOVEXError(ex, "DeleteRecord", gModuleName)
         End Try
 
     End Function

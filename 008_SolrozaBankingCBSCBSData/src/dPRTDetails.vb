@@ -23,7 +23,7 @@ Public Class dPRTDetails
             End If
             GetRecord = OpenDataTable(lsSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -40,7 +40,7 @@ Public Class dPRTDetails
             Next
             InsertUpdateRecord = UpdateDataTable(rs)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     'Description: This function is used to open the recordset using
@@ -49,7 +49,7 @@ Public Class dPRTDetails
         Try
             GetRecordsetByQuery = OpenDataTable(strSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordsetByQuery", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordsetByQuery", gModuleName)
         End Try
     End Function
     Public Function GetList() As Object
@@ -57,7 +57,7 @@ Public Class dPRTDetails
             Dim sqlstr As String = "Select " & dbHelper.GetFieldNames(TableName) & " from PRTDetails"
             GetList = OpenDataTable(sqlstr, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 

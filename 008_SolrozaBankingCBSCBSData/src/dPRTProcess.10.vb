@@ -83,7 +83,7 @@ Partial Public Class dPRTProcess
             Return OpenDataTable(SqlStr, TableName, True)
         Catch ex As Exception
             ' Wraps any failure with the procedure and module names before rethrowing it.
-            Throw VSTLError(ex, ProcName & "", gModuleName, True)
+            Throw LANVOVEXError(ex, ProcName & "", gModuleName, True)
         End Try
     End Function
 
@@ -251,7 +251,7 @@ Partial Public Class dPRTProcess
             Return OpenDataTable(SqlStr, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, ProcName & "", gModuleName, True)
+            Throw LANVOVEXError(ex, ProcName & "", gModuleName, True)
         End Try
     End Function
 

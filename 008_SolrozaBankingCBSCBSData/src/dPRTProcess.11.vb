@@ -130,7 +130,7 @@ Partial Public Class dPRTProcess
 
             BGExpRevExtInvk = OpenDataTable(SqlStr, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "BGExpRevExtInvk", gModuleName, True)
+            Throw LANVOVEXError(ex, "BGExpRevExtInvk", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -227,7 +227,7 @@ Partial Public Class dPRTProcess
 
             Return dtLocker
         Catch ex As Exception
-            Throw VSTLError(ex, "LockerApplication", gModuleName, True)
+            Throw LANVOVEXError(ex, "LockerApplication", gModuleName, True)
         Finally
             ' Return has already taken dtLocker before Finally runs, so clearing the local here
             ' does not affect the table handed back.
@@ -271,7 +271,7 @@ Partial Public Class dPRTProcess
             End If
             NewDepositRate = OpenDataTable(SqlStr, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "NewDepositRate", gModuleName, True)
+            Throw LANVOVEXError(ex, "NewDepositRate", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -313,7 +313,7 @@ Partial Public Class dPRTProcess
             End If
             SurityNotice = OpenDataTable(SqlStr, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "SurityNotice", gModuleName, True)
+            Throw LANVOVEXError(ex, "SurityNotice", gModuleName, True)
         End Try
     End Function
 

@@ -156,8 +156,8 @@ Partial Public Class dPRTProcess
 
         Catch ex As Exception
             ' Any failure, including an error from the database, reaches the caller as the
-            ' exception built by VSTLError, tagged with this method name.
-            Throw basGen.VSTLError(ex, "OCCReminderPRt", gModuleName, True)
+            ' exception built by LANVOVEXError, tagged with this method name.
+            Throw basGen.LANVOVEXError(ex, "OCCReminderPRt", gModuleName, True)
 
         End Try
     End Function
@@ -279,7 +279,7 @@ Partial Public Class dPRTProcess
             Return myrs
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "OBCReminderPRt", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "OBCReminderPRt", gModuleName, True)
         End Try
     End Function
 
@@ -349,7 +349,7 @@ Partial Public Class dPRTProcess
             Return myrs
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "OCcAckno ", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "OCcAckno ", gModuleName, True)
         End Try
     End Function
 
@@ -382,7 +382,7 @@ Partial Public Class dPRTProcess
             Rs = OpenDataTable(SqlStr, TableName, True)
             Return Rs
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "OtherPaymentPRTRs", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "OtherPaymentPRTRs", gModuleName, True)
         End Try
     End Function
 #End Region

@@ -107,7 +107,7 @@ Partial Public Class dPRTProcess
         Catch ex As Exception
             ' The error is wrapped with the method and module names and thrown again, so
             ' callers never receive a partial table.
-            Throw VSTLError(ex, "MinorToMajor", gModuleName, True)
+            Throw LANVOVEXError(ex, "MinorToMajor", gModuleName, True)
         End Try
     End Function
 
@@ -153,7 +153,7 @@ Partial Public Class dPRTProcess
             QISStmtNotSubmit = OpenDataTable(ssql, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "QISStmtNotSubmit", gModuleName, True)
+            Throw LANVOVEXError(ex, "QISStmtNotSubmit", gModuleName, True)
         End Try
     End Function
 
@@ -214,7 +214,7 @@ Partial Public Class dPRTProcess
             ApprLetterToParty = OpenDataTable(ssql, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ApprLetterToParty", gModuleName, True)
+            Throw LANVOVEXError(ex, "ApprLetterToParty", gModuleName, True)
         End Try
     End Function
 
@@ -286,7 +286,7 @@ Partial Public Class dPRTProcess
             InOperativeAcTrn = OpenDataTable(ssql, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InOperativeAcTrn", gModuleName, True)
+            Throw LANVOVEXError(ex, "InOperativeAcTrn", gModuleName, True)
         End Try
     End Function
 
@@ -352,7 +352,7 @@ Partial Public Class dPRTProcess
             UsedCheque = OpenDataTable(ssql, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UsedCheque", gModuleName, True)
+            Throw LANVOVEXError(ex, "UsedCheque", gModuleName, True)
         End Try
     End Function
 
@@ -375,7 +375,7 @@ Partial Public Class dPRTProcess
             GetSurety = OpenDataTable(ssql, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSurety", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetSurety", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -444,7 +444,7 @@ Partial Public Class dPRTProcess
             sSQL.Append(" order by a.acno")
             SavingInterestCertRs = OpenDataTable(sSQL.ToString, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "LoanInterestCertRs", gModuleName, True)
+            Throw LANVOVEXError(ex, "LoanInterestCertRs", gModuleName, True)
         Finally
             Select Case DBType
                 Case EnumClass.DataBaseTypeEnum.Oracle

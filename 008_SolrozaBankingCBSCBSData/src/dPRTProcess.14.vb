@@ -55,7 +55,7 @@ Partial Public Class dPRTProcess
             Return OpenDataTable(SqlStr, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "LoanInterestCertRs", gModuleName, True)
+            Throw LANVOVEXError(ex, "LoanInterestCertRs", gModuleName, True)
 
         Finally
 
@@ -151,7 +151,7 @@ Partial Public Class dPRTProcess
             Return OpenDataTable(SqlStr, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FDBalanceCertRs", gModuleName, True)
+            Throw LANVOVEXError(ex, "FDBalanceCertRs", gModuleName, True)
 
         Finally
             ' The Oracle table is a real table, so it is dropped here even when a query throws.
@@ -239,7 +239,7 @@ Partial Public Class dPRTProcess
             Return OpenDataTable(SqlStr, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FDBalanceCertRsEVBEFEN", gModuleName, True)
+            Throw LANVOVEXError(ex, "FDBalanceCertRsEVBEFEN", gModuleName, True)
 
         Finally
             If DBType = EnumClass.DataBaseTypeEnum.Oracle Then

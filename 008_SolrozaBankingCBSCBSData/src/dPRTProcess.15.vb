@@ -76,7 +76,7 @@ Partial Public Class dPRTProcess
 			sel = sel & " order by a.acno"
 			LoanInterestCertRs = OpenDataTable(sel, TableName, True)
 		Catch excep As Exception
-            Throw VSTLError(excep, "LoanInterestCertRs", gModuleName, True)
+            Throw LANVOVEXError(excep, "LoanInterestCertRs", gModuleName, True)
 		End Try
 	End Function
 	
@@ -119,7 +119,7 @@ Partial Public Class dPRTProcess
                 & " " & pTCustNo & " and BranchCode = " & BrCode & " "
             VisaPassport = OpenDataTable(sel, TableName, True)
         Catch excep As Exception
-            Throw VSTLError(excep, "LockerApplication", gModuleName, True)
+            Throw LANVOVEXError(excep, "LockerApplication", gModuleName, True)
         End Try
     End Function
 	
@@ -151,7 +151,7 @@ Partial Public Class dPRTProcess
             GetAllCharges = OpenDataTable(sel, TableName, True)
 
         Catch excep As Exception
-            Throw VSTLError(excep, "LockerApplication", gModuleName, True)
+            Throw LANVOVEXError(excep, "LockerApplication", gModuleName, True)
         End Try
 
     End Function
@@ -177,7 +177,7 @@ Partial Public Class dPRTProcess
 
             GetDebitBalance = OpenDataTable(sel, TableName, True)
         Catch excep As Exception
-            Throw VSTLError(excep, "LockerApplication", gModuleName, True)
+            Throw LANVOVEXError(excep, "LockerApplication", gModuleName, True)
         End Try
 
     End Function
@@ -231,7 +231,7 @@ Partial Public Class dPRTProcess
                 & " and a.CustomerNumber = cu.Code "
             GetChargesAdvice = OpenDataTable(sel, TableName, True)
         Catch excep As Exception
-            Throw VSTLError(excep, "GetChargesAdvice", gModuleName, True)
+            Throw LANVOVEXError(excep, "GetChargesAdvice", gModuleName, True)
         End Try
     End Function
 End Class

@@ -49,9 +49,9 @@ Partial Public Class dPRTProcess
             End If
             Return (OpenDataTable(sql, TableName, True))
         Catch ex As Exception
-            ' Any failure, including a bad date conversion, is rethrown through VSTLError
+            ' Any failure, including a bad date conversion, is rethrown through LANVOVEXError
             ' tagged with this method's name.
-            Throw VSTLError(ex, "PPFAgentCommision", gModuleName, True)
+            Throw LANVOVEXError(ex, "PPFAgentCommision", gModuleName, True)
         End Try
     End Function
     '************************************************************************************************
@@ -90,7 +90,7 @@ Partial Public Class dPRTProcess
             End If
             Return (OpenDataTable(sql, TableName, True))
         Catch ex As Exception
-            Throw VSTLError(ex, "RBIAgentCommision", gModuleName, True)
+            Throw LANVOVEXError(ex, "RBIAgentCommision", gModuleName, True)
         End Try
     End Function
     '************************************************************************************************
@@ -197,7 +197,7 @@ Partial Public Class dPRTProcess
             End If
             Return OpenDataTable(strQry, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAuditQueryPRT", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAuditQueryPRT", gModuleName, True)
         End Try
     End Function
     '' For CPCS Payment Query
@@ -220,7 +220,7 @@ Partial Public Class dPRTProcess
                     " and " & ToACNo & " "
             Return OpenDataTable(strQry, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCPCSQueryPRT", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCPCSQueryPRT", gModuleName, True)
         End Try
     End Function
     Function GetCPCSINTQueryPRT(ByVal ReceiveDate As Date, ByVal Branchid As Integer) As DataTable
@@ -240,7 +240,7 @@ Partial Public Class dPRTProcess
                     GetDateStringForSQL(ReceiveDate, False) & "' and CPCSB.BranchCode=" & Branchid & " "
             Return OpenDataTable(strQry, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCPCSINTQueryPRT", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCPCSINTQueryPRT", gModuleName, True)
         End Try
     End Function
     Function GETCCRENEW(ByVal CustInd As String, ByVal StAcno As Double, ByVal EndAcno As Double, ByVal StDate As Date, ByVal EndDate As Date, ByVal WorkingDate As Object, Optional ByVal mShowSecondDate As Boolean = False) As DataTable
@@ -264,7 +264,7 @@ Partial Public Class dPRTProcess
                      " order by AC.acno "
             Return OpenDataTable(strQry, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GETCCRENEW", gModuleName, True)
+            Throw LANVOVEXError(ex, "GETCCRENEW", gModuleName, True)
         End Try
     End Function
     Function GetSecurityLetterPRT(ByVal FromACType As Integer, ByVal ToACtype As Integer, ByVal FromACNo As Double, ByVal ToACNo As Double) As DataTable
@@ -290,7 +290,7 @@ Partial Public Class dPRTProcess
                      " WHERE AdSecu.Status<>9 and AdSecu.Acno between " & FromACNo & " and " & ToACNo & " and " & GetIsNullForSQL() & "(ac.status,0)<>9  "
             Return OpenDataTable(strQry, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSecurityLetterPRT", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetSecurityLetterPRT", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -399,7 +399,7 @@ Partial Public Class dPRTProcess
             Return (pTable)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetChequeClearingCertificates", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetChequeClearingCertificates", gModuleName, True)
         End Try
     End Function
 

@@ -28,7 +28,7 @@ Partial Public Class dPRTProcess
             dTable = OpenDataTable(strSQL, "GetChequeBookReqLetter", True)
             Return dTable
         Catch ex As Exception
-            Throw VSTLError(ex, "GetChequeBookReqLetter", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetChequeBookReqLetter", gModuleName, True)
         End Try
     End Function
     Public Function getDataForFDVoucher(ByRef blndata As Boolean, ByVal Sbrcode As Integer, ByVal EBrcode As Integer, ByVal StAcno As Double, ByVal EndAcno As Double, _
@@ -115,7 +115,7 @@ Partial Public Class dPRTProcess
             pTable = OpenDataTable(strSQL & " order by a.acno, d.depositnumber", "", True)
             Return pTable
         Catch ex As Exception
-            Throw VSTLError(ex, "getVoucherPrint", gModuleName, True)
+            Throw LANVOVEXError(ex, "getVoucherPrint", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -145,7 +145,7 @@ Partial Public Class dPRTProcess
             End If
 
             ' Only the first matching row's scroll is used. A null ScrollID makes CInt raise an
-            ' error, which is rethrown through VSTLError.
+            ' error, which is rethrown through LANVOVEXError.
             scid = CInt(daTable.Rows(0).Item("ScrollID"))
             If scid = 0 Then
                 Return dTable
@@ -158,7 +158,7 @@ Partial Public Class dPRTProcess
             Return daTable
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDataTableForNewFdAdvice", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetDataTableForNewFdAdvice", gModuleName, True)
         End Try
     End Function
 
@@ -222,7 +222,7 @@ Partial Public Class dPRTProcess
             End If
             Return daTable
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDataTableForNewFdAdvice", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetDataTableForNewFdAdvice", gModuleName, True)
         End Try
     End Function
     Public Function GetDataTableNSCKVP(ByVal RegNo As String, Optional ByVal FromDate As Date = Nothing, Optional ByVal ToDate As Date = Nothing, _
@@ -268,7 +268,7 @@ Partial Public Class dPRTProcess
             End If
             Return daTable
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDataTableNSCKVP", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetDataTableNSCKVP", gModuleName, True)
         End Try
     End Function
     Public Function GetStrFrmStockTran(ByVal mAcno As Double, ByVal FromDate As Date, ByVal ToDate As Date) As DataTable
@@ -283,7 +283,7 @@ Partial Public Class dPRTProcess
             daTable = OpenDataTable(strSQL, "StockTransaction", True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLmtDocExpir", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetLmtDocExpir", gModuleName, True)
         End Try
         ' daTable is always assigned when this line is reached, since the catch block never falls
         ' through.
@@ -340,7 +340,7 @@ Partial Public Class dPRTProcess
 
             Return dTable
         Catch ex As Exception
-            Throw VSTLError(ex, "GetInsurRenew", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetInsurRenew", gModuleName, True)
         End Try
     End Function
     Public Function GetTDSProjection(ByVal StCusNo As Double, ByVal EndCusNo As Double) As DataTable
@@ -359,7 +359,7 @@ Partial Public Class dPRTProcess
             dTable = OpenDataTable(strSQL, TableName, True)
             Return dTable
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTDSProjection", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetTDSProjection", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -400,7 +400,7 @@ Partial Public Class dPRTProcess
             dTable = OpenDataTable(strSQL, TableName, True)
             Return dTable
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPDCtransaction", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetPDCtransaction", gModuleName, True)
         End Try
     End Function
 End Class

@@ -39,7 +39,7 @@ Partial Public Class dPRTProcess
             strSQL = strSQL & " order by a.acno asc, i.auto desc"
             dt = OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "InterestRateChangeAdvice", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "InterestRateChangeAdvice", gModuleName, True)
         End Try
         Return dt
     End Function
@@ -85,7 +85,7 @@ Partial Public Class dPRTProcess
 
             dt = OpenDataTable(strsql, TableName, True)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetLockerRentReceipt", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetLockerRentReceipt", gModuleName, True)
         End Try
         Return dt
     End Function
@@ -130,7 +130,7 @@ Partial Public Class dPRTProcess
             End If
             dt = OpenDataTable(strsql, TableName, True)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetBorrowingTrnList", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetBorrowingTrnList", gModuleName, True)
         End Try
         Return dt
 
@@ -176,7 +176,7 @@ Partial Public Class dPRTProcess
 
             dt = OpenDataTable(strSQL, "", True)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetAcCloseCertificate", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetAcCloseCertificate", gModuleName, True)
         End Try
         Return dt
     End Function
@@ -276,7 +276,7 @@ Partial Public Class dPRTProcess
             End Select
             dt = OpenDataTable(sqlstr.ToString, "", True)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetAdviceMessage", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetAdviceMessage", gModuleName, True)
         Finally
             sqlstr = Nothing
         End Try
@@ -284,7 +284,7 @@ Partial Public Class dPRTProcess
     End Function
     ''' <summary>
     ''' The date bounds arrive as Object and go through CDate. A value that cannot convert throws,
-    ''' and the Catch rethrows it through VSTLError.
+    ''' and the Catch rethrows it through LANVOVEXError.
     ''' </summary>
     Public Function GetDataForIBCMemo(ByVal mOwnOther As Integer, ByVal mfromIccNo As Integer, ByVal mToIccNo As Integer, ByVal mfromIBCType As Integer, ByVal mToIBcType As Integer, ByVal mFromBrCode As Integer, ByVal mToBranchCode As Integer, ByVal mFromIbcDate As Object, ByVal mToIbcDate As Object, ByVal mFromBillAmt As Decimal, _
                                            ByVal mToBillAmt As Decimal, ByVal mBranchCode As Integer) As DataTable
@@ -310,7 +310,7 @@ Partial Public Class dPRTProcess
             End If
             dt = OpenDataTable(strsql, TableName, True)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetDataForIBCMemo", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetDataForIBCMemo", gModuleName, True)
         End Try
         Return dt
     End Function

@@ -75,7 +75,7 @@ Partial Public Class dPRTProcess
         Catch Excep As Exception
             ' Every method here wraps its exception with its own name and the module name and
             ' rethrows it.
-            Throw VSTLError(Excep, "GetDataForICCAdvice", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetDataForICCAdvice", gModuleName, True)
         End Try
     End Function
 
@@ -106,7 +106,7 @@ Partial Public Class dPRTProcess
             If IsNothing(dt) OrElse dt.Rows.Count = 0 Then Return Nothing
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetKVPLICMatureData", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetKVPLICMatureData", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -132,7 +132,7 @@ Partial Public Class dPRTProcess
             Return OpenDataTable(SqlStr, "", True)
 
         Catch Excep As Exception
-            Throw VSTLError(Excep, "getKVPLICMatureACData", gModuleName, True)
+            Throw LANVOVEXError(Excep, "getKVPLICMatureACData", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -231,7 +231,7 @@ Partial Public Class dPRTProcess
 
             getCustoDocNotReceived = OpenDataTable(mSqlString, "", True)
         Catch Excep As Exception
-            Throw VSTLError(Excep, "getCustoDocNotReceived", gModuleName, True)
+            Throw LANVOVEXError(Excep, "getCustoDocNotReceived", gModuleName, True)
         End Try
 
 
@@ -365,7 +365,7 @@ Partial Public Class dPRTProcess
             If IsNothing(dt) OrElse dt.Rows.Count = 0 Then Return Nothing
             Return dt
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GETNpaAccountForNotice", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GETNpaAccountForNotice", gModuleName, True)
         End Try
 
     End Function
@@ -383,7 +383,7 @@ Partial Public Class dPRTProcess
             dt = OpenDataTable(SqlStr, "AccountType", True)
             If dt.Rows.Count <> 0 Then Return True Else Return False
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAccountTypeisSoc", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAccountTypeisSoc", gModuleName, True)
         End Try
     End Function
 

@@ -442,9 +442,9 @@ Partial Public Class dPRTProcess
             FDIntTDSCertiRS = OpenDataTable(TS.ToString, TableName, True)
 
         Catch ex As Exception
-            ' Any failure, including a date that CDate cannot convert, is passed to VSTLError, and
+            ' Any failure, including a date that CDate cannot convert, is passed to LANVOVEXError, and
             ' the exception it returns is thrown.
-            Throw VSTLError(ex, "FDIntTDSCertiRS", gModuleName, True)
+            Throw LANVOVEXError(ex, "FDIntTDSCertiRS", gModuleName, True)
         Finally
             TS = Nothing
         End Try

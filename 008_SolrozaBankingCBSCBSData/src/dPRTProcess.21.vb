@@ -151,8 +151,8 @@ Partial Public Class dPRTProcess : Inherits clsCommon
 
             Return dt
         Catch ex As Exception
-            ' Errors are rethrown through VSTLError with this method's name and the module name.
-            Throw VSTLError(ex, "GetCashVoucherPrintWelvariaForBatch", gModuleName, True)
+            ' Errors are rethrown through LANVOVEXError with this method's name and the module name.
+            Throw LANVOVEXError(ex, "GetCashVoucherPrintWelvariaForBatch", gModuleName, True)
         End Try
     End Function
 

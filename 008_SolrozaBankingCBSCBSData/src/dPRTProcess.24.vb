@@ -49,7 +49,7 @@ Partial Public Class dPRTProcess
 
         Catch ex As Exception
             ' Passes the method and module names so the rethrown error names where it came from.
-            Throw VSTLError(ex, "GetInstallemntAmountChangeLetter", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetInstallemntAmountChangeLetter", gModuleName, True)
         End Try
     End Function
 
@@ -89,7 +89,7 @@ Partial Public Class dPRTProcess
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPaymentInstructionCancellationLetter", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetPaymentInstructionCancellationLetter", gModuleName, True)
         End Try
     End Function
 
@@ -119,7 +119,7 @@ Partial Public Class dPRTProcess
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDisbursementDueReminder", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetDisbursementDueReminder", gModuleName, True)
         End Try
     End Function
 
@@ -165,14 +165,14 @@ Partial Public Class dPRTProcess
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLoanProjectionBalanceCerti", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetLoanProjectionBalanceCerti", gModuleName, True)
         End Try
     End Function
 
     ''' <summary>
     ''' Returns bills with status 7 whose number, type, amount and date all fall inside the given
     ''' inclusive ranges. The date arguments are Object and go through CDate. A value CDate cannot
-    ''' convert throws and is rethrown through VSTLError.
+    ''' convert throws and is rethrown through LANVOVEXError.
     ''' </summary>
     Public Function GetDataForIBCReturnMemo(ByVal mOwnOther As Integer, ByVal mfromIccNo As Integer, ByVal mToIccNo As Integer, ByVal mfromIBCType As Integer, ByVal mToIBcType As Integer, ByVal mFromBrCode As Integer, _
            ByVal mToBranchCode As Integer, ByVal mFromIbcDate As Object, ByVal mToIbcDate As Object, ByVal mFromBillAmt As Decimal, ByVal mToBillAmt As Decimal) As DataTable
@@ -191,7 +191,7 @@ Partial Public Class dPRTProcess
             GetDataForIBCReturnMemo = OpenDataTable(vSQLText, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDataForIBCReturnMemo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetDataForIBCReturnMemo", gModuleName, True)
         End Try
     End Function
 
@@ -234,7 +234,7 @@ Partial Public Class dPRTProcess
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetECSCreditInterest", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetECSCreditInterest", gModuleName, True)
         End Try
     End Function
 
@@ -279,7 +279,7 @@ Partial Public Class dPRTProcess
             GetICCDespatchedSchedule = OpenDataTable(vSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetICCDespatchedSchedule", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetICCDespatchedSchedule", gModuleName, True)
         End Try
     End Function
 #End Region

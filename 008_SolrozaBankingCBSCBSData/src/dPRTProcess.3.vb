@@ -44,7 +44,7 @@ Partial Public Class dPRTProcess
             BSNLPRTRs = OpenDataTable(mClause, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "BSNLPRTRs", gModuleName, True)
+            Throw LANVOVEXError(ex, "BSNLPRTRs", gModuleName, True)
 
         End Try
 
@@ -206,7 +206,7 @@ Partial Public Class dPRTProcess
             GetBalanceConfermation = OpenDataTable(SQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBalanceConfermation", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetBalanceConfermation", gModuleName, True)
         End Try
 
     End Function
@@ -234,7 +234,7 @@ Partial Public Class dPRTProcess
             GetFdRenAdvice = OpenDataTable(SQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFdRenAdvice", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetFdRenAdvice", gModuleName, True)
 
         End Try
     End Function
@@ -303,7 +303,7 @@ Partial Public Class dPRTProcess
             GetSiExecut = OpenDataTable(SQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSiExecut", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetSiExecut", gModuleName, True)
         End Try
 
     End Function

@@ -46,7 +46,7 @@ Partial Public Class dPRTProcess
 
             Return OpenDataTable(strSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetStopPayRevAdv", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetStopPayRevAdv", gModuleName, True)
         End Try
 
     End Function
@@ -67,7 +67,7 @@ Partial Public Class dPRTProcess
 
             Return OpenDataTable(strSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLmtDPExcessAdv", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetLmtDPExcessAdv", gModuleName, True)
         End Try
 
     End Function
@@ -122,7 +122,7 @@ Partial Public Class dPRTProcess
 
             Return OpenDataTable(strcon, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetInsurRenew", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetInsurRenew", gModuleName, True)
         End Try
 
     End Function
@@ -199,7 +199,7 @@ Partial Public Class dPRTProcess
 
             Return OpenDataTable(strcon, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLmtDocExpir", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetLmtDocExpir", gModuleName, True)
         End Try
 
     End Function
@@ -246,7 +246,7 @@ Partial Public Class dPRTProcess
 
             Return OpenDataTable(strcon, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLmtDocExpirForGenAdv", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetLmtDocExpirForGenAdv", gModuleName, True)
         End Try
 
     End Function
@@ -270,7 +270,7 @@ Partial Public Class dPRTProcess
 
             Return OpenDataTable(strSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFDMature", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetFDMature", gModuleName, True)
         End Try
 
     End Function
@@ -324,7 +324,7 @@ Partial Public Class dPRTProcess
 
             Return OpenDataTable(strSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetGeneralAdvice", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetGeneralAdvice", gModuleName, True)
         End Try
 
     End Function

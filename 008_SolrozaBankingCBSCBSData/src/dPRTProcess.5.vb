@@ -36,7 +36,7 @@ Partial Public Class dPRTProcess
 
             Return OpenDataTable(SqlST, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetGeneralAdviceAuto", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetGeneralAdviceAuto", gModuleName, True)
         End Try
 
     End Function
@@ -78,7 +78,7 @@ Partial Public Class dPRTProcess
 
             Return OpenDataTable(SqlST, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetGeneralAdviceAutoNew", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetGeneralAdviceAutoNew", gModuleName, True)
         End Try
 
     End Function
@@ -390,7 +390,7 @@ Partial Public Class dPRTProcess
                 Return Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "getVoucherPrint", gModuleName, True)
+            Throw LANVOVEXError(ex, "getVoucherPrint", gModuleName, True)
         End Try
     End Function
 

@@ -262,8 +262,8 @@ Partial Public Class dPRTProcess
        ExecuteQuery(query, True, 180)
      End If
    Catch ex As Exception
-     ' Every failure is rethrown through VSTLError with the method and module name.
-     Throw VSTLError(ex, "getSIVoucherPrint", gModuleName, True)
+     ' Every failure is rethrown through LANVOVEXError with the method and module name.
+     Throw LANVOVEXError(ex, "getSIVoucherPrint", gModuleName, True)
    End Try
  End Function
 

@@ -51,7 +51,7 @@ Partial Public Class dPRTProcess
             End If
             ' An explicit list of entry numbers takes precedence over the sRecno..Erecno range. A
             ' non-numeric entry in pList makes GetNumericInList throw, and that surfaces through
-            ' VSTLError.
+            ' LANVOVEXError.
             If pList <> "" Then
                 SqlSClause += " and  d.auto in ( " & GetNumericInList(pList) & ")  "
             ElseIf sRecno <> 0 Then
@@ -181,7 +181,7 @@ Partial Public Class dPRTProcess
             Tmpdt = OpenDataTable(SqlTxt.ToString, "", True)
             Return Tmpdt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCashVoucherPrint", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCashVoucherPrint", gModuleName, True)
         Finally
             SqlTxt = Nothing
         End Try
@@ -227,7 +227,7 @@ Partial Public Class dPRTProcess
             Tmpdt = OpenDataTable(SqlTxt.ToString, "", True)
             Return Tmpdt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOutwdReturnMemo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetOutwdReturnMemo", gModuleName, True)
         Finally
             SqlTxt = Nothing
         End Try
@@ -260,7 +260,7 @@ Partial Public Class dPRTProcess
             Tmpdt = OpenDataTable(SqlTxt.ToString, "", True)
             Return Tmpdt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetIwdReturnMemo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetIwdReturnMemo", gModuleName, True)
         Finally
             SqlTxt = Nothing
         End Try
@@ -293,7 +293,7 @@ Partial Public Class dPRTProcess
             Tmpdt = OpenDataTable(SqlStr, TableName, True)
             Return Tmpdt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFdAcknowledgement", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetFdAcknowledgement", gModuleName, True)
         End Try
     End Function
 #End Region

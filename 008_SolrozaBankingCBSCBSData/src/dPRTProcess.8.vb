@@ -28,7 +28,7 @@ Partial Public Class dPRTProcess
             dt = OpenDataTable(strsql, "", True)
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetTdsCerti", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetTdsCerti", gModuleName, True)
         End Try
         Return dt
     End Function
@@ -46,7 +46,7 @@ Partial Public Class dPRTProcess
             dt = OpenDataTable(strsql, TableName, True)
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetFdIntAdv", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetFdIntAdv", gModuleName, True)
         End Try
         Return dt
     End Function
@@ -73,7 +73,7 @@ Partial Public Class dPRTProcess
             dt = OpenDataTable(strsql, TableName, True)
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetNewImmediatPrint", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetNewImmediatPrint", gModuleName, True)
         End Try
         Return dt
     End Function
@@ -125,7 +125,7 @@ Partial Public Class dPRTProcess
             dt = OpenDataTable(strsql, TableName, True)
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "ThanksToIntroducer", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "ThanksToIntroducer", gModuleName, True)
         End Try
         Return dt
     End Function
@@ -213,7 +213,7 @@ Partial Public Class dPRTProcess
 
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "NewAcConformation", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "NewAcConformation", gModuleName, True)
         End Try
         Return dt
     End Function
@@ -263,7 +263,7 @@ Partial Public Class dPRTProcess
             dt = OpenDataTable(strsql, TableName, True)
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "MinBalanceNotMaintein", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "MinBalanceNotMaintein", gModuleName, True)
         End Try
         Return dt
     End Function
@@ -314,7 +314,7 @@ Partial Public Class dPRTProcess
             dt = OpenDataTable(strsql, TableName, True)
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "MinBalanceNotMainteinForDataCeter", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "MinBalanceNotMainteinForDataCeter", gModuleName, True)
         End Try
         Return dt
     End Function
@@ -381,7 +381,7 @@ Partial Public Class dPRTProcess
             dt = OpenDataTable(strsql, TableName, True)
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "InspectionNotDone", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "InspectionNotDone", gModuleName, True)
         End Try
         Return dt
     End Function

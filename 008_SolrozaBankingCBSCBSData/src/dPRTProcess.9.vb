@@ -56,8 +56,8 @@ Partial Public Class dPRTProcess
             AcBecomeNpa = OpenDataTable(pCmd, TableName, True)
 
         Catch ex As Exception
-            ' Errors are rethrown through VSTLError with the method and module names attached.
-            Throw VSTLError(ex, "AcBecomeNpa", gModuleName, True)
+            ' Errors are rethrown through LANVOVEXError with the method and module names attached.
+            Throw LANVOVEXError(ex, "AcBecomeNpa", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -147,7 +147,7 @@ Partial Public Class dPRTProcess
                 InstallmentNotPaid = OpenDataTable(pCmd.ToString, TableName, True)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "InstallmentNotPaid", gModuleName, True)
+            Throw LANVOVEXError(ex, "InstallmentNotPaid", gModuleName, True)
         Finally
             If pCmd IsNot Nothing Then
                 pCmd.Length = 0
@@ -217,7 +217,7 @@ Partial Public Class dPRTProcess
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InstallmentDueIntimation", gModuleName, True)
+            Throw LANVOVEXError(ex, "InstallmentDueIntimation", gModuleName, True)
         Finally
             If pCmd IsNot Nothing Then
                 pCmd.Length = 0
@@ -305,7 +305,7 @@ Partial Public Class dPRTProcess
             GetLimitSanction = OpenDataTable(pStr, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLimitSanction", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetLimitSanction", gModuleName, True)
         End Try
     End Function
 

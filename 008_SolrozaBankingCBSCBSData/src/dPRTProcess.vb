@@ -28,7 +28,7 @@ Partial Public Class dPRTProcess
         Try
             Return OpenDataTable(strSql, TableName, True)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetPrtRecord", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetPrtRecord", gModuleName, True)
         End Try
     End Function
 #End Region
@@ -64,7 +64,7 @@ Partial Public Class dPRTProcess
 
             Return OpenDataTable(StrSql, TableName, True)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "UtilityPRTRs", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "UtilityPRTRs", gModuleName, True)
         End Try
     End Function
 

@@ -23,7 +23,7 @@ Public Class dPassBook
             End If
             Return OpenDataTable(SqlQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -31,7 +31,7 @@ Public Class dPassBook
         Try
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -75,7 +75,7 @@ Public Class dPassBook
 
             Return OpenDataTable(SqlQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordsForPassbook", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordsForPassbook", gModuleName, True)
         End Try
     End Function
 #End Region

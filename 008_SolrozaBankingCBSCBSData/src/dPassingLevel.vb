@@ -23,7 +23,7 @@ Public Class dPassingLevel
             SqlQuery = String.Format(SqlQuery, TableName, LevelCode, BranchGrade, CurrencyCode.ToUpper().Replace("'", "''"))
             Return OpenDataTable(SqlQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -31,7 +31,7 @@ Public Class dPassingLevel
         Try
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -59,7 +59,7 @@ Public Class dPassingLevel
 
             Return OpenDataTable(strSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -76,7 +76,7 @@ Public Class dPassingLevel
                 GetList = GetList()
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -88,7 +88,7 @@ Public Class dPassingLevel
             Dim SQL As String = String.Format("SELECT a.*,b.Descr FROM PassingLevel_Net a INNER JOIN LevelDesc b ON a.Code=b.Code AND a.BranchGrade={0} AND UPPER(a.CurrencyCode)='{1}' ORDER BY a.Code", BranchGrade, CurrencyCode.ToUpper().Replace("'", "''"))
             Return OpenDataTable(SQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -119,7 +119,7 @@ Public Class dPassingLevel
                 GetDescription = CStr(objDescr)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDescriptiong", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetDescriptiong", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -149,7 +149,7 @@ Public Class dPassingLevel
 
             Return OpenDataTable(SQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAllLevels", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAllLevels", gModuleName, True)
         End Try
     End Function
 
@@ -189,7 +189,7 @@ Public Class dPassingLevel
                 GetUserslevelLimit = CDec(objLimit)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUserslevelLimit", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUserslevelLimit", gModuleName, True)
         Finally
             objLimit = Nothing
         End Try
@@ -224,7 +224,7 @@ Public Class dPassingLevel
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetThresholdLimit", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetThresholdLimit", gModuleName, True)
         Finally
             objThreshold = Nothing
         End Try
@@ -312,7 +312,7 @@ Public Class dPassingLevel
             End If
             Return OpenDataTable(SqlQuery, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "IsTrnApproved", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsTrnApproved", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -327,7 +327,7 @@ Public Class dPassingLevel
             ExecuteScalar(strSql, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertIntoApproval", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertIntoApproval", gModuleName, True)
         End Try
     End Sub
     ''' <summary>
@@ -347,7 +347,7 @@ Public Class dPassingLevel
 
             Return OpenDataTable(SqlQuery, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "IsTrnApproved", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsTrnApproved", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -365,7 +365,7 @@ Public Class dPassingLevel
             ExecuteScalar(strSql, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertIntoApproval", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertIntoApproval", gModuleName, True)
         End Try
     End Sub
     ''' <summary>
@@ -386,7 +386,7 @@ Public Class dPassingLevel
             ExecuteScalar(strSql, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertIntoApproval", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertIntoApproval", gModuleName, True)
         End Try
     End Sub
 #End Region

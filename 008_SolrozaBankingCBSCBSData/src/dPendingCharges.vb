@@ -23,7 +23,7 @@ Public Class dPendingCharges
             Dim dt As DataTable = Me.OpenDataTable(sSQL, TableName)
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -111,7 +111,7 @@ Public Class dPendingCharges
             sSQL = " Select " & GetIsNullForSQL() & "(sum(Pendingamount),0) from PendingCharges where AcNo  = " & pAcNo & " and (iscollected is null or iscollected = 0) "
             RetVal = CDbl(ExecuteScalar(sSQL))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTotalPendingChargesForAcNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetTotalPendingChargesForAcNo", gModuleName)
         End Try
         Return RetVal
     End Function

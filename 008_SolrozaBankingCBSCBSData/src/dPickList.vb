@@ -12,13 +12,13 @@ Imports System.Threading
 ''' branches on DBType. The Oracle text uses nvl, || and substr with plain aliases; the other uses
 ''' isnull, + and right with double-quoted aliases containing spaces. A caller reading columns by
 ''' name therefore sees different names on each database. Two failure styles coexist: some methods
-''' log through VSTLError and return an empty table or Nothing, while others throw VSTLError's
+''' log through LANVOVEXError and return an empty table or Nothing, while others throw LANVOVEXError's
 ''' result.
 ''' </summary>
 Public Class dPickList
     Inherits DataCommon
     ''' <summary>
-    ''' Module name passed to every VSTLError call so that logged errors point back to this class.
+    ''' Module name passed to every LANVOVEXError call so that logged errors point back to this class.
     ''' </summary>
     Const gModuleName As String = "dPickList"
 
@@ -32,7 +32,7 @@ Public Class dPickList
             'do query in picklist and return datatable
             GetData = OpenDataTable(sQuery)
         Catch ex As Exception
-            VSTLError(ex, "GetRecord", gModuleName)
+            LANVOVEXError(ex, "GetRecord", gModuleName)
             GetData = Nothing
         End Try
     End Function
@@ -51,7 +51,7 @@ Public Class dPickList
             OpenDataTable(sQuery, dt)
 
         Catch ex As Exception
-            VSTLError(ex, "GetTokenList", gModuleName)
+            LANVOVEXError(ex, "GetTokenList", gModuleName)
         End Try
         Return dt
     End Function
@@ -65,7 +65,7 @@ Public Class dPickList
             OpenDataTable(sQuery, dt)
 
         Catch ex As Exception
-            VSTLError(ex, "GetTokenList", gModuleName)
+            LANVOVEXError(ex, "GetTokenList", gModuleName)
         End Try
         Return dt
     End Function
@@ -88,7 +88,7 @@ Public Class dPickList
             OpenDataTable(sQuery, GetTokenForCashWithDrawal)
 
         Catch ex As Exception
-            VSTLError(ex, "GetTokenForCashWithDrawal", gModuleName)
+            LANVOVEXError(ex, "GetTokenForCashWithDrawal", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -106,7 +106,7 @@ Public Class dPickList
             OpenDataTable(sQuery, GetTokenForMultipleCashWithDrawal)
 
         Catch ex As Exception
-            VSTLError(ex, "GetTokenForMultipleCashWithDrawal", gModuleName)
+            LANVOVEXError(ex, "GetTokenForMultipleCashWithDrawal", gModuleName)
         End Try
     End Function
 
@@ -117,7 +117,7 @@ Public Class dPickList
             sQuery = "select code,name from  clearingbanks where CityCode=" & CityCode
             OpenDataTable(sQuery, GetClearingBankList)
         Catch ex As Exception
-            VSTLError(ex, "GetClearingBankList", gModuleName)
+            LANVOVEXError(ex, "GetClearingBankList", gModuleName)
         End Try
     End Function
 
@@ -129,7 +129,7 @@ Public Class dPickList
 
             OpenDataTable(sQuery, GetClearingBranchList)
         Catch ex As Exception
-            VSTLError(ex, "GetClearingBranchList", gModuleName)
+            LANVOVEXError(ex, "GetClearingBranchList", gModuleName)
         End Try
     End Function
     Public Function GetConstituentBankList() As DataTable
@@ -139,7 +139,7 @@ Public Class dPickList
             sQuery = "Select BankCode,Name from ConstituentBank"
             OpenDataTable(sQuery, GetConstituentBankList)
         Catch ex As Exception
-            VSTLError(ex, "GetConstituentBankList", gModuleName)
+            LANVOVEXError(ex, "GetConstituentBankList", gModuleName)
         End Try
     End Function
 
@@ -158,7 +158,7 @@ Public Class dPickList
 
             OpenDataTable(sQuery, GetConstituentBankList)
         Catch ex As Exception
-            VSTLError(ex, "GetConstituentBankList", gModuleName)
+            LANVOVEXError(ex, "GetConstituentBankList", gModuleName)
         End Try
     End Function
     Public Function GetConstituentBankListWithAcNo(ByVal AcNo As Long) As DataTable
@@ -170,7 +170,7 @@ Public Class dPickList
             sQuery = "Select BankCode,Name from ConstituentBank WHERE " & GetIsNullForSQL() & "(AcNo,0)=" & AcNo
             OpenDataTable(sQuery, GetConstituentBankListWithAcNo)
         Catch ex As Exception
-            VSTLError(ex, "GetConstituentBankListWithAcNo", gModuleName)
+            LANVOVEXError(ex, "GetConstituentBankListWithAcNo", gModuleName)
         End Try
     End Function
 
@@ -181,7 +181,7 @@ Public Class dPickList
             sQuery = "Select CBrCode,Name from ConstituentBranch where CBCode=" & CBCode
             OpenDataTable(sQuery, GetConstituentBranchList)
         Catch ex As Exception
-            VSTLError(ex, "GetConstituentBranchList", gModuleName)
+            LANVOVEXError(ex, "GetConstituentBranchList", gModuleName)
         End Try
     End Function
 
@@ -204,7 +204,7 @@ Public Class dPickList
 
             OpenDataTable(sQuery, GetBranchList)
         Catch ex As Exception
-            VSTLError(ex, "GetBranchList", gModuleName)
+            LANVOVEXError(ex, "GetBranchList", gModuleName)
         End Try
     End Function
 
@@ -242,7 +242,7 @@ Public Class dPickList
             End If
 
         Catch ex As Exception
-            VSTLError(ex, "GetScheduleType", gModuleName)
+            LANVOVEXError(ex, "GetScheduleType", gModuleName)
         Finally
             dPrm = Nothing
             dRem = Nothing
@@ -255,7 +255,7 @@ Public Class dPickList
         Try
             Return dRem.GetRecordScheduletypeMst(RmType, intCRDR)
         Catch ex As Exception
-            VSTLError(ex, "GetScheduleTypeAsPerMst", gModuleName)
+            LANVOVEXError(ex, "GetScheduleTypeAsPerMst", gModuleName)
         Finally
             dRem = Nothing
         End Try
@@ -287,7 +287,7 @@ Public Class dPickList
             sQuery = "Select code ,AlphaCode as Name from Users where authorised=1 and indicator<>99  and (disabled is null or disabled=0) and branchcode=" & BranchCode
             OpenDataTable(sQuery, GetAuthoList)
         Catch ex As Exception
-            VSTLError(ex, "GetAuthoList", gModuleName)
+            LANVOVEXError(ex, "GetAuthoList", gModuleName)
         End Try
     End Function
     Public Function GetBankList() As DataTable
@@ -303,7 +303,7 @@ Public Class dPickList
             End If
             OpenDataTable(sQuery, GetBankList)
         Catch ex As Exception
-            VSTLError(ex, "GetAuthoList", gModuleName)
+            LANVOVEXError(ex, "GetAuthoList", gModuleName)
         End Try
     End Function
 
@@ -314,7 +314,7 @@ Public Class dPickList
             sQuery = "select Code,Name from Customer where minor <> 1"
             OpenDataTable(sQuery, GetCustomerList)
         Catch ex As Exception
-            VSTLError(ex, "GetCustomerList", gModuleName)
+            LANVOVEXError(ex, "GetCustomerList", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -347,7 +347,7 @@ Public Class dPickList
             End If
             OpenDataTable(sQuery, GetCustomerPickList)
         Catch ex As Exception
-            VSTLError(ex, "GetCustomerList", gModuleName)
+            LANVOVEXError(ex, "GetCustomerList", gModuleName)
         End Try
     End Function
 
@@ -386,7 +386,7 @@ Public Class dPickList
             End If
             OpenDataTable(sQuery, GetBankCrLine)
         Catch ex As Exception
-            VSTLError(ex, "", gModuleName)
+            LANVOVEXError(ex, "", gModuleName)
         End Try
     End Function
 
@@ -406,7 +406,7 @@ Public Class dPickList
 
             OpenDataTable(sQuery, GetCustomerPurposeList)
         Catch ex As Exception
-            VSTLError(ex, "", gModuleName)
+            LANVOVEXError(ex, "", gModuleName)
         End Try
     End Function
 
@@ -423,7 +423,7 @@ Public Class dPickList
                      " select code,Descr from Purpose where code >=(select Purpose3From From BankCreditLine  where Auto= 1) and code  <=(select Purpose3To From BankCreditLine   where Auto= 1)"
             OpenDataTable(sQuery, GetPurposeList)
         Catch ex As Exception
-            VSTLError(ex, "", gModuleName)
+            LANVOVEXError(ex, "", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -439,7 +439,7 @@ Public Class dPickList
                      " select code,Descr from Industry where code >=(select Industry3From From BankCreditLine  where Auto= 1) and code  <=(select Industry3To From BankCreditLine  where Auto= 1)"
             OpenDataTable(sQuery, GetIndustryList)
         Catch ex As Exception
-            VSTLError(ex, "", gModuleName)
+            LANVOVEXError(ex, "", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -455,7 +455,7 @@ Public Class dPickList
                      " select code,Descr from Scheme where code >=(select Scheme3From From BankCreditLine  where Auto= 1) and code  <=(select Scheme3To From BankCreditLine  where Auto= 1)"
             OpenDataTable(sQuery, GetSchemeList)
         Catch ex As Exception
-            VSTLError(ex, "", gModuleName)
+            LANVOVEXError(ex, "", gModuleName)
         End Try
     End Function
     Public Function GetDepositePickList(ByVal AcNo As Double) As DataTable
@@ -465,7 +465,7 @@ Public Class dPickList
             sQuery = "select DepositNumber,DepositAmount," & GetIsNullForSQL() & "(receiptNumber,'') as ReceiptNumber from  DepositMaster where " & GetIsNullForSQL() & "(status,0) <> 9 and AcNo = " & AcNo
             OpenDataTable(sQuery, GetDepositePickList)
         Catch ex As Exception
-            VSTLError(ex, "GetDepositePickList", gModuleName)
+            LANVOVEXError(ex, "GetDepositePickList", gModuleName)
         End Try
     End Function
     Public Function GetChequeBook(ByVal AcNo As Double) As DataTable
@@ -475,7 +475,7 @@ Public Class dPickList
             sQuery = "select  ChequeNumber from chequeBook where Acno = " & AcNo & ""
             OpenDataTable(sQuery, GetChequeBook)
         Catch ex As Exception
-            VSTLError(ex, "GetDepositePickList", gModuleName)
+            LANVOVEXError(ex, "GetDepositePickList", gModuleName)
         End Try
     End Function
     Public Function GetThirdPartyProductList() As DataTable
@@ -485,7 +485,7 @@ Public Class dPickList
             sQuery = "select Code,ShortName,Descriptioin from ThirdPartyProductMaster"
             OpenDataTable(sQuery, GetThirdPartyProductList)
         Catch ex As Exception
-            VSTLError(ex, "GetDepositePickList", gModuleName)
+            LANVOVEXError(ex, "GetDepositePickList", gModuleName)
         End Try
     End Function
     Public Function GetTransportMaterList() As DataTable
@@ -502,7 +502,7 @@ Public Class dPickList
 
             OpenDataTable(sQuery, GetTransportMaterList)
         Catch ex As Exception
-            VSTLError(ex, "GetTransportMaterList", gModuleName)
+            LANVOVEXError(ex, "GetTransportMaterList", gModuleName)
         End Try
     End Function
 
@@ -514,7 +514,7 @@ Public Class dPickList
                      "WHERE Authorised=0 AND " & GetIsNullForSQL() & "(Status,0) <> 9 AND CustNo=" & CustNo & " ORDER BY SecurityCrLineNo"
             OpenDataTable(sQuery, GetCustomerSecurityLineList)
         Catch ex As Exception
-            VSTLError(ex, "GetCustomerSecurityLineList", gModuleName)
+            LANVOVEXError(ex, "GetCustomerSecurityLineList", gModuleName)
         End Try
     End Function
 
@@ -538,7 +538,7 @@ Public Class dPickList
             End Select
             OpenDataTable(sQuery, GetInstrumentFavouringList)
         Catch ex As Exception
-            VSTLError(ex, "GetInstrumentFavouringList", gModuleName)
+            LANVOVEXError(ex, "GetInstrumentFavouringList", gModuleName)
         End Try
     End Function
 
@@ -565,9 +565,9 @@ Public Class dPickList
 
             OpenDataTable(sQuery, GetDraftPaymentList)
         Catch ex As Exception
-            ' From here on, most methods throw the exception VSTLError returns. Failures reach the
+            ' From here on, most methods throw the exception LANVOVEXError returns. Failures reach the
             ' caller instead of producing an empty table.
-            Throw VSTLError(ex, "GetDraftPaymentList", gModuleName)
+            Throw LANVOVEXError(ex, "GetDraftPaymentList", gModuleName)
         End Try
     End Function
 
@@ -578,7 +578,7 @@ Public Class dPickList
             sQuery = "Select Accountcode, Description From RemitParameters where type=1"
             OpenDataTable(sQuery, GetDDAccounts)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDraftPaymentList", gModuleName)
+            Throw LANVOVEXError(ex, "GetDraftPaymentList", gModuleName)
         End Try
     End Function
     Public Function GetMTAccounts() As DataTable
@@ -588,7 +588,7 @@ Public Class dPickList
             sQuery = "Select Accountcode, Description From RemitParameters where type=2"
             OpenDataTable(sQuery, GetMTAccounts)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDraftPaymentList", gModuleName)
+            Throw LANVOVEXError(ex, "GetDraftPaymentList", gModuleName)
         End Try
     End Function
     Public Function GetTTAccounts() As DataTable
@@ -598,7 +598,7 @@ Public Class dPickList
             sQuery = "Select Accountcode, Description From RemitParameters where type=3"
             OpenDataTable(sQuery, GetTTAccounts)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDraftPaymentList", gModuleName)
+            Throw LANVOVEXError(ex, "GetDraftPaymentList", gModuleName)
         End Try
     End Function
 
@@ -618,7 +618,7 @@ Public Class dPickList
                      " ORDER BY a.name "
             OpenDataTable(sQuery, GetGLAccounts)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDraftPaymentList", gModuleName)
+            Throw LANVOVEXError(ex, "GetDraftPaymentList", gModuleName)
         End Try
     End Function
     ' GL entry accounts picklist
@@ -650,7 +650,7 @@ Public Class dPickList
 
             OpenDataTable(sQuery, GetGLEntryAccounts)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDraftPaymentList", gModuleName)
+            Throw LANVOVEXError(ex, "GetDraftPaymentList", gModuleName)
         End Try
     End Function
     ' Pointer accounts linked with office accounts
@@ -674,7 +674,7 @@ Public Class dPickList
             sQuery += " and UPPER(currencycode) = '" & Replace(currcode.ToUpper, "'", "''") & "'"
             OpenDataTable(sQuery, GetPointerEntryAccounts)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDraftPaymentList", gModuleName)
+            Throw LANVOVEXError(ex, "GetDraftPaymentList", gModuleName)
         End Try
     End Function
     ' Pwd Gateway Account in Cashier Entry
@@ -698,7 +698,7 @@ Public Class dPickList
             sQuery += " and UPPER(currencycode) = '" & Replace(currcode.ToUpper, "'", "''") & "'"
             OpenDataTable(sQuery, GetPwdGatewayAcs)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDraftPaymentList", gModuleName)
+            Throw LANVOVEXError(ex, "GetDraftPaymentList", gModuleName)
         End Try
     End Function
 
@@ -709,7 +709,7 @@ Public Class dPickList
             sQuery = "select Code , Name from customer where  customertype not in (" & BaseTypeEnum.TrustCC & "," & BaseTypeEnum.CorporateHouseCC & ")"
             OpenDataTable(sQuery, GetCustFamilyRep)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCustFamilyRep", gModuleName)
+            Throw LANVOVEXError(ex, "GetCustFamilyRep", gModuleName)
         End Try
     End Function
 
@@ -729,7 +729,7 @@ Public Class dPickList
                      " And Code NOT IN (SELECT CustomerNumber From BlackListedCustomers) "
             OpenDataTable(sQuery, GuardianCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GuardianCode", gModuleName)
+            Throw LANVOVEXError(ex, "GuardianCode", gModuleName)
         End Try
     End Function
 
@@ -750,7 +750,7 @@ Public Class dPickList
                      " order by tokenid "
             OpenDataTable(sQuery, GetTokenListForMultipleCashWithdraw)
         Catch ex As Exception
-            VSTLError(ex, "GetTokenListForMultipleCashWithdraw", gModuleName)
+            LANVOVEXError(ex, "GetTokenListForMultipleCashWithdraw", gModuleName)
         End Try
     End Function
 
@@ -793,7 +793,7 @@ Public Class dPickList
             OpenDataTable(sQuery, GetIccIbcRemittanceBill)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetIccIbcRemittanceBill", gModuleName)
+            Throw LANVOVEXError(ex, "GetIccIbcRemittanceBill", gModuleName)
         End Try
     End Function
 
@@ -804,7 +804,7 @@ Public Class dPickList
             sQuery = " SELECT Code,BuyerName FROM BuyerMaster WHERE BranchCode = " & BranchCode
             OpenDataTable(sQuery, GetBuyerMaster)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBuyerMaster", gModuleName)
+            Throw LANVOVEXError(ex, "GetBuyerMaster", gModuleName)
         End Try
     End Function
 
@@ -830,7 +830,7 @@ Public Class dPickList
             End If
             OpenDataTable(sQuery, GetBranchUsers)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBranchUsers", gModuleName)
+            Throw LANVOVEXError(ex, "GetBranchUsers", gModuleName)
         End Try
     End Function
 
@@ -847,7 +847,7 @@ Public Class dPickList
                 GetCustomerCreditLineNoByAcNo = GetCustomerCreditLineNoByCustNo(CLng(CustomerID))
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCustomerCreditLineNoByAcNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetCustomerCreditLineNoByAcNo", gModuleName)
         End Try
     End Function
 
@@ -867,7 +867,7 @@ Public Class dPickList
             End If
             OpenDataTable(sQuery, GetCustomerCreditLineNoByCustNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCustomerCreditLineNoByCustNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetCustomerCreditLineNoByCustNo", gModuleName)
         End Try
     End Function
 
@@ -882,7 +882,7 @@ Public Class dPickList
                 GetCustomerCreditLineForGuaranteeByAcNo = GetCustomerCreditLineForGuaranteeByCustNo(CLng(CustomerID))
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCustomerCreditLineForGuaranteeByAcNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetCustomerCreditLineForGuaranteeByAcNo", gModuleName)
         End Try
     End Function
 
@@ -902,7 +902,7 @@ Public Class dPickList
 
             OpenDataTable(sQuery, GetCustomerCreditLineForGuaranteeByCustNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCustomerCreditLineForGuaranteeByCustNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetCustomerCreditLineForGuaranteeByCustNo", gModuleName)
         End Try
     End Function
 
@@ -919,7 +919,7 @@ Public Class dPickList
             GetLimitNature.Columns(0).ColumnName = "Code"
             GetLimitNature.Columns(1).ColumnName = "Description"
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLimitNature", gModuleName)
+            Throw LANVOVEXError(ex, "GetLimitNature", gModuleName)
         End Try
     End Function
 
@@ -957,7 +957,7 @@ Public Class dPickList
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSecurityNature", gModuleName)
+            Throw LANVOVEXError(ex, "GetSecurityNature", gModuleName)
         End Try
     End Function
     Public Function GetGuaranteeLineNo(ByVal AcNo As Double) As DataTable
@@ -973,7 +973,7 @@ Public Class dPickList
             End If
             OpenDataTable(sQuery, GetGuaranteeLineNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetGuaranteeLineNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetGuaranteeLineNo", gModuleName)
         End Try
     End Function
     Public Function GetCreditMaturityAc() As DataTable
@@ -984,7 +984,7 @@ Public Class dPickList
                 " from Accounts A,Accountmaster Am where Basetype in (2,3,4,5) and " & GetIsNullForSQL() & "(status,0) <> 9 and A.acno = am.acno"
             OpenDataTable(sQuery, GetCreditMaturityAc)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCreditMaturityAc", gModuleName)
+            Throw LANVOVEXError(ex, "GetCreditMaturityAc", gModuleName)
         End Try
     End Function
 
@@ -1002,7 +1002,7 @@ Public Class dPickList
             End If
             OpenDataTable(sQuery, GetAccountLimitNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAccountLimitNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetAccountLimitNo", gModuleName)
         End Try
     End Function
 
@@ -1032,7 +1032,7 @@ Public Class dPickList
             End If
             OpenDataTable(sQuery, GetAccountSecurityNature)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAccountSecurityNature", gModuleName)
+            Throw LANVOVEXError(ex, "GetAccountSecurityNature", gModuleName)
         End Try
     End Function
 
@@ -1049,7 +1049,7 @@ Public Class dPickList
             End If
             OpenDataTable(sQuery, GetGuaranteeLimit)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAccountLimitNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetAccountLimitNo", gModuleName)
         End Try
     End Function
 
@@ -1060,7 +1060,7 @@ Public Class dPickList
             sQuery = "SELECT Code,DebitAcNo as AcNo,Amount as Amount FROM StandingInstruction WHERE Authorised = 0 AND BranchCode = " & BranchCode
             OpenDataTable(sQuery, GetStandingInstruction)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetStandingInstruction", gModuleName)
+            Throw LANVOVEXError(ex, "GetStandingInstruction", gModuleName)
         End Try
     End Function
 
@@ -1077,7 +1077,7 @@ Public Class dPickList
                 GetLimitNatureName = ObjLimitNatureName
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLimitNatureName", gModuleName)
+            Throw LANVOVEXError(ex, "GetLimitNatureName", gModuleName)
         End Try
     End Function
 
@@ -1092,7 +1092,7 @@ Public Class dPickList
                 GetSecurityNatureName = ObjSeNatureName
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSecurityNatureName", gModuleName)
+            Throw LANVOVEXError(ex, "GetSecurityNatureName", gModuleName)
         End Try
     End Function
 
@@ -1107,7 +1107,7 @@ Public Class dPickList
                 GetIndustryName = ObjIndustryName
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetIndustryName", gModuleName)
+            Throw LANVOVEXError(ex, "GetIndustryName", gModuleName)
         End Try
     End Function
 
@@ -1122,7 +1122,7 @@ Public Class dPickList
                 GetSchemeName = ObjSchemeName
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSchemeName", gModuleName)
+            Throw LANVOVEXError(ex, "GetSchemeName", gModuleName)
         End Try
     End Function
 
@@ -1137,7 +1137,7 @@ Public Class dPickList
                 GetPurposeName = ObjPurposeName
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPurposeName", gModuleName)
+            Throw LANVOVEXError(ex, "GetPurposeName", gModuleName)
         End Try
     End Function
 
@@ -1154,7 +1154,7 @@ Public Class dPickList
                      " BranchCode=" & BranchCode & " AND AcNo=" & AcNo & " AND " & GetIsNullForSQL() & "(Status,0)=0 AND TrnDate='" & GetDateStringForSQL(TrnDate) & "'"
             GetPOListForCancellation = OpenDataTable(sQuery)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPOListForCancellation", gModuleName)
+            Throw LANVOVEXError(ex, "GetPOListForCancellation", gModuleName)
         End Try
     End Function
 
@@ -1166,7 +1166,7 @@ Public Class dPickList
                      "BranchCode=" & BranchCode & " AND AcNo=" & AcNo & " AND " & GetIsNullForSQL() & "(Status,0)=0 AND TrnDate='" & GetDateStringForSQL(TrnDate) & "'"
             GetPOListForDuplicate = OpenDataTable(sQuery)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPOListForDuplicate", gModuleName)
+            Throw LANVOVEXError(ex, "GetPOListForDuplicate", gModuleName)
         End Try
     End Function
 
@@ -1193,7 +1193,7 @@ Public Class dPickList
 
             GetPOListForRevalidate = OpenDataTable(sQuery)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPOListForRevalidate", gModuleName)
+            Throw LANVOVEXError(ex, "GetPOListForRevalidate", gModuleName)
         End Try
     End Function
 
@@ -1205,7 +1205,7 @@ Public Class dPickList
                      "BranchCode=" & BranchCode & " AND AcNo=" & AcNo & " AND " & GetIsNullForSQL() & "(Status,0)=0 AND TrnDate='" & GetDateStringForSQL(TrnDate) & "'"
             GetPOListForStopPayment = OpenDataTable(sQuery)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPOListForStopPayment", gModuleName)
+            Throw LANVOVEXError(ex, "GetPOListForStopPayment", gModuleName)
         End Try
     End Function
 
@@ -1216,7 +1216,7 @@ Public Class dPickList
             sQuery = " select LockerType,BranchCode from lockerBranchParameter where BranchCode  = " & BranchCode & " and LockerWithAlpha = " & PWithAlpha
             GetLockerType = OpenDataTable(sQuery)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPOListForStopPayment", gModuleName)
+            Throw LANVOVEXError(ex, "GetPOListForStopPayment", gModuleName)
         End Try
     End Function
     Public Function GetPOListForReversal(ByVal BranchCode As Integer, ByVal AcNo As Long, ByVal TrnDate As Date) As DataTable
@@ -1227,7 +1227,7 @@ Public Class dPickList
                      "BranchCode=" & BranchCode & " AND AcNo=" & AcNo & " AND " & GetIsNullForSQL() & "(Status,0)=0 AND TrnDate='" & GetDateStringForSQL(TrnDate) & "'"
             GetPOListForReversal = OpenDataTable(sQuery)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPOListForReversal", gModuleName)
+            Throw LANVOVEXError(ex, "GetPOListForReversal", gModuleName)
         End Try
     End Function
 
@@ -1240,7 +1240,7 @@ Public Class dPickList
             Dim sQuery As String = dbHelper.GetSelectQuery("dailytransactions") & " where branchcode = " & pBrCode & " and trndate = '" & GetDateStringForSQL(pWorDate) & "' "
             GetAutoNo = OpenDataTable(sQuery, "CheckSameTrn")
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAutoNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetAutoNo", gModuleName)
         End Try
     End Function
 
@@ -1250,7 +1250,7 @@ Public Class dPickList
             Dim sQuery As String = "select C.Acno,A.Name,C.Auto from CapitalBidderMst C,Accounts A where c.acno = a.acno "
             getBidderAcno = OpenDataTable(sQuery)
         Catch ex As Exception
-            Throw VSTLError(ex, "getBidderAcno", gModuleName)
+            Throw LANVOVEXError(ex, "getBidderAcno", gModuleName)
         End Try
     End Function
     Public Function GetAccountSubTypeInd(ByVal pAcno As Double, ByVal PCurrency As String) As DataTable
@@ -1263,7 +1263,7 @@ Public Class dPickList
             Return OpenDataTable(sQuery)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAccountSubTypeInd", gModuleName)
+            Throw LANVOVEXError(ex, "GetAccountSubTypeInd", gModuleName)
         End Try
     End Function
 
@@ -1344,7 +1344,7 @@ Public Class dPickList
             ' computed column.
             Return OpenDataTable(strQ)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCahMangmentView", gModuleName)
+            Throw LANVOVEXError(ex, "GetCahMangmentView", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -1402,7 +1402,7 @@ Public Class dPickList
 
             Return OpenDataTable(strQ)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCahMangmentTell", gModuleName)
+            Throw LANVOVEXError(ex, "GetCahMangmentTell", gModuleName)
         End Try
     End Function
 
@@ -1417,7 +1417,7 @@ Public Class dPickList
                                    " Where acno in (select HOAccountNumber from BranchHOAccounts where BranchCode = " & pBranchCode & ") "
             Return OpenDataTable(sQuery)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetInterBrCur", gModuleName)
+            Throw LANVOVEXError(ex, "GetInterBrCur", gModuleName)
         End Try
     End Function
 
@@ -1443,7 +1443,7 @@ Public Class dPickList
 
             Return OpenDataTable(sQuery)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetInterBrBalance", gModuleName)
+            Throw LANVOVEXError(ex, "GetInterBrBalance", gModuleName)
         End Try
     End Function
 
@@ -1484,7 +1484,7 @@ Public Class dPickList
             End If
             GetInterBr = OpenDataTable(sQuery)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetInterBr", gModuleName)
+            Throw LANVOVEXError(ex, "GetInterBr", gModuleName)
         End Try
     End Function
 
@@ -1500,7 +1500,7 @@ Public Class dPickList
             End If
             GetSuretyList = OpenDataTable(sQuery)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSuretyList", gModuleName)
+            Throw LANVOVEXError(ex, "GetSuretyList", gModuleName)
         End Try
     End Function
 
@@ -1509,7 +1509,7 @@ Public Class dPickList
         Try
             GetSuretyList = GetSuretyList(0)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSuretyList", gModuleName)
+            Throw LANVOVEXError(ex, "GetSuretyList", gModuleName)
         End Try
     End Function
 
@@ -1528,7 +1528,7 @@ Public Class dPickList
             End If
             GetRTGSBankList = OpenDataTable(sQuery)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRTGSBankList", gModuleName)
+            Throw LANVOVEXError(ex, "GetRTGSBankList", gModuleName)
         End Try
     End Function
     ' Gets cashier voucher deposit details
@@ -1539,7 +1539,7 @@ Public Class dPickList
             sQuery = dbHelper.GetSelectQuery("Dailytransactions") & " where VoucherTakenFrom = 13 and VoucherType = 1 and  crdr < 4 and auto = " & pAutoNo
             GetCashierVoucherDepostit = OpenDataTable(sQuery)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCashierVoucherDepostit", gModuleName)
+            Throw LANVOVEXError(ex, "GetCashierVoucherDepostit", gModuleName)
         End Try
     End Function
 
@@ -1562,7 +1562,7 @@ Public Class dPickList
                      " AND d.auto = " & pAutoNo & " AND d.TrnDate='" & GetDateStringForSQL(pTrnDate) & "' AND d.BranchCode=" & pBranchCode
             GetCashierVoucherDepostit = OpenDataTable(sQuery)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCashierVoucherDepostit", gModuleName)
+            Throw LANVOVEXError(ex, "GetCashierVoucherDepostit", gModuleName)
         End Try
     End Function
 
@@ -1574,7 +1574,7 @@ Public Class dPickList
             sQuery = dbHelper.GetSelectQuery("Dailytransactions") & " where VoucherTakenFrom = 13 and VoucherType = 1 and  crdr > 3 and auto = " & pAutoNo
             GetCashierVoucherWith = OpenDataTable(sQuery)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCashierVoucherWith", gModuleName)
+            Throw LANVOVEXError(ex, "GetCashierVoucherWith", gModuleName)
         End Try
     End Function
 
@@ -1595,7 +1595,7 @@ Public Class dPickList
                      " d.crdr > 3 AND d.auto = " & pAutoNo & " AND d.TrnDate='" & GetDateStringForSQL(pTrnDate) & "' AND d.BranchCode=" & pBranchCode
             GetCashierVoucherWith = OpenDataTable(sQuery)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCashierVoucherWith", gModuleName)
+            Throw LANVOVEXError(ex, "GetCashierVoucherWith", gModuleName)
         End Try
     End Function
 
@@ -1645,7 +1645,7 @@ Public Class dPickList
 
             GetPartyStaChangeHis = OpenDataTable(sQuery)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRTGSBankList", gModuleName)
+            Throw LANVOVEXError(ex, "GetRTGSBankList", gModuleName)
         End Try
     End Function
 
@@ -1658,7 +1658,7 @@ Public Class dPickList
                      " ORDER BY BankCode"
             GetOCCBankList = OpenDataTable(sQuery)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOCCBankList", gModuleName)
+            Throw LANVOVEXError(ex, "GetOCCBankList", gModuleName)
         End Try
     End Function
 
@@ -1671,7 +1671,7 @@ Public Class dPickList
                      " ORDER BY EnglishDate"
             GetRegionDateList = OpenDataTable(sQuery)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRegionDateList", gModuleName)
+            Throw LANVOVEXError(ex, "GetRegionDateList", gModuleName)
         End Try
     End Function
 
@@ -1701,7 +1701,7 @@ Public Class dPickList
                 dtRegionDate.Dispose()
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRegionDateXML", gModuleName)
+            Throw LANVOVEXError(ex, "GetRegionDateXML", gModuleName)
         End Try
     End Function
 
@@ -1717,7 +1717,7 @@ Public Class dPickList
             OpenDataTable(sQuery, GetBrokerList)
 
         Catch ex As Exception
-            VSTLError(ex, "GetBrokerList", gModuleName)
+            LANVOVEXError(ex, "GetBrokerList", gModuleName)
         End Try
     End Function
 
@@ -1735,7 +1735,7 @@ Public Class dPickList
             sQuery &= " order by code"
             OpenDataTable(sQuery, GetBondControlList)
         Catch ex As Exception
-            VSTLError(ex, "GetBondControlList", gModuleName)
+            LANVOVEXError(ex, "GetBondControlList", gModuleName)
         End Try
     End Function
 
@@ -1747,7 +1747,7 @@ Public Class dPickList
                      " WHERE " & GetIsNullForSQL() & "(Status,0) <> 9 ORDER BY Code"
             OpenDataTable(sQuery, GetPPOControlList)
         Catch ex As Exception
-            VSTLError(ex, "GetPPOControlList", gModuleName)
+            LANVOVEXError(ex, "GetPPOControlList", gModuleName)
         End Try
     End Function
 
@@ -1768,7 +1768,7 @@ Public Class dPickList
             End If
             OpenDataTable(sQuery, GetShareScriptList)
         Catch ex As Exception
-            VSTLError(ex, "GetShareScriptList", gModuleName)
+            LANVOVEXError(ex, "GetShareScriptList", gModuleName)
         End Try
     End Function
     ' Commemorative code list
@@ -1779,7 +1779,7 @@ Public Class dPickList
             sQuery = "select Code,Description from CommemoRativeMst where status = 0 "
             OpenDataTable(sQuery, GetCommemoCode)
         Catch ex As Exception
-            VSTLError(ex, "GetCommemoCode", gModuleName)
+            LANVOVEXError(ex, "GetCommemoCode", gModuleName)
         End Try
     End Function
     Public Function GetDPLIST(ByVal mDPType As Int16) As DataTable
@@ -1789,7 +1789,7 @@ Public Class dPickList
             sQuery = "select DPID,DPName from dpmaster where dptype = " & mDPType & " order by DPID"
             OpenDataTable(sQuery, GetDPLIST)
         Catch ex As Exception
-            VSTLError(ex, "GetDPLIST", gModuleName)
+            LANVOVEXError(ex, "GetDPLIST", gModuleName)
         End Try
     End Function
     Public Function GetDPClientList(ByVal mDPId As String) As DataTable
@@ -1802,7 +1802,7 @@ Public Class dPickList
                      "and UPPER(dpid)='" & Replace(mDPId.Trim.ToUpper, "'", "''") & "' order by ClientId"
             OpenDataTable(sQuery, GetDPClientList)
         Catch ex As Exception
-            VSTLError(ex, "GetDPClientList", gModuleName)
+            LANVOVEXError(ex, "GetDPClientList", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -1816,7 +1816,7 @@ Public Class dPickList
             sQuery = "select ScriptCode,CompanyName from ShareScriptMaster where authorised = 1 and " & GetIsNullForSQL() & "(status,0) <> 9 and stockexchg=" & mExchange & " order by ScriptCode"
             OpenDataTable(sQuery, GetShareScriptList)
         Catch ex As Exception
-            VSTLError(ex, "GetShareScriptList", gModuleName)
+            LANVOVEXError(ex, "GetShareScriptList", gModuleName)
         End Try
     End Function
     Public Function GetCMSCollectionAgentsList() As DataTable
@@ -1835,7 +1835,7 @@ Public Class dPickList
 
             OpenDataTable(sQuery, GetCMSCollectionAgentsList)
         Catch ex As Exception
-            VSTLError(ex, "GetCMSCollectionAgentsList", gModuleName)
+            LANVOVEXError(ex, "GetCMSCollectionAgentsList", gModuleName)
         End Try
     End Function
 
@@ -1847,7 +1847,7 @@ Public Class dPickList
 
             OpenDataTable(sQuery, GetCMSList)
         Catch ex As Exception
-            VSTLError(ex, "GetCMSList", gModuleName)
+            LANVOVEXError(ex, "GetCMSList", gModuleName)
         End Try
     End Function
     Public Function GetCMSPickUpPoints() As DataTable
@@ -1865,7 +1865,7 @@ Public Class dPickList
             End If
             OpenDataTable(sQuery, GetCMSPickUpPoints)
         Catch ex As Exception
-            VSTLError(ex, "GetCMSPickUpPoints", gModuleName)
+            LANVOVEXError(ex, "GetCMSPickUpPoints", gModuleName)
         End Try
     End Function
     Public Function GetGlPlBalanceSheetAc() As DataTable
@@ -1879,7 +1879,7 @@ Public Class dPickList
                       GetIsNullForSQL() & "(a.Authorised,0) = 0 "
             OpenDataTable(sQuery, GetGlPlBalanceSheetAc)
         Catch ex As Exception
-            VSTLError(ex, "GetGlPlBalanceSheetAc", gModuleName)
+            LANVOVEXError(ex, "GetGlPlBalanceSheetAc", gModuleName)
         End Try
     End Function
     Public Function GetListForVaultTransfer(ByVal pCurrencyCode As String) As DataTable
@@ -1908,7 +1908,7 @@ Public Class dPickList
             End If
             GetListForVaultTransfer = OpenDataTable(sQuery)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForVaultTransfer", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForVaultTransfer", gModuleName)
         End Try
     End Function
     Public Function GetHotKeys(ByVal pUserID As Integer) As DataTable
@@ -1922,7 +1922,7 @@ Public Class dPickList
                      " ORDER BY a.HotKey"
             GetHotKeys = OpenDataTable(sQuery)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetHotKeys", gModuleName)
+            Throw LANVOVEXError(ex, "GetHotKeys", gModuleName)
         End Try
     End Function
     Public Function GetIMFCodeNameOnlyLeaf() As DataTable
@@ -1931,7 +1931,7 @@ Public Class dPickList
             Dim sQuery As String = " select Code,Descr  from imfcodemaster where UPPER(brlf) = 'L'  "
             GetIMFCodeNameOnlyLeaf = OpenDataTable(sQuery)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetIMFCodeNameOnlyLeaf", gModuleName)
+            Throw LANVOVEXError(ex, "GetIMFCodeNameOnlyLeaf", gModuleName)
         End Try
     End Function
     Public Function GetSecurityIdList(ByVal mBaseCode As Int16) As DataTable
@@ -1953,7 +1953,7 @@ Public Class dPickList
             End If
             GetSecurityIdList = OpenDataTable(sQuery)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSecurityId", gModuleName)
+            Throw LANVOVEXError(ex, "GetSecurityId", gModuleName)
         End Try
     End Function
 
@@ -1965,7 +1965,7 @@ Public Class dPickList
                      " where c.Auto = cb.CapNoteAuto and c.status = 2 and c.isExpired = 1 "
             OpenDataTable(sQuery, GetCapitalNotesAuto)
         Catch ex As Exception
-            VSTLError(ex, "GetCapitalNotesAuto", gModuleName)
+            LANVOVEXError(ex, "GetCapitalNotesAuto", gModuleName)
         End Try
     End Function
 
@@ -1978,7 +1978,7 @@ Public Class dPickList
                                    " ORDER BY a.CPCSAcNo "
             OpenDataTable(sQuery, GetCPCSAcList)
         Catch ex As Exception
-            VSTLError(ex, "GetCPCSAcList", gModuleName)
+            LANVOVEXError(ex, "GetCPCSAcList", gModuleName)
         End Try
     End Function
 
@@ -1990,7 +1990,7 @@ Public Class dPickList
                       " where G.acno = a.acno  and G.AccountNature=41 and UPPER(A.currencycode)='" & Replace(currenycode.ToUpper, "'", "''") & "'"
             OpenDataTable(sQuery, GetGLACList)
         Catch ex As Exception
-            VSTLError(ex, "GetGLACList", gModuleName)
+            LANVOVEXError(ex, "GetGLACList", gModuleName)
         End Try
     End Function
     ' For IBIT receiving
@@ -2002,7 +2002,7 @@ Public Class dPickList
                       " where G.acno = a.acno and a.currencycode=c.code  and C.NumCode=" & currencycode & " and  a.actype=1 order by g.acno"
             OpenDataTable(sQuery, GetGLACListCurrencywise)
         Catch ex As Exception
-            VSTLError(ex, "GetGLACListCurrencywise", gModuleName)
+            LANVOVEXError(ex, "GetGLACListCurrencywise", gModuleName)
         End Try
     End Function
 
@@ -2014,7 +2014,7 @@ Public Class dPickList
                       " where G.acno = a.acno  and G.AccountNature=5 "
             OpenDataTable(sQuery, GetACList)
         Catch ex As Exception
-            VSTLError(ex, "GetACList", gModuleName)
+            LANVOVEXError(ex, "GetACList", gModuleName)
         End Try
     End Function
 
@@ -2029,7 +2029,7 @@ Public Class dPickList
             End If
             OpenDataTable(sQuery, GetUserList)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBranchUsers", gModuleName)
+            Throw LANVOVEXError(ex, "GetBranchUsers", gModuleName)
         End Try
     End Function
 
@@ -2047,7 +2047,7 @@ Public Class dPickList
 
             OpenDataTable(sQuery, GetConstituentUserList)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBranchUsers", gModuleName)
+            Throw LANVOVEXError(ex, "GetBranchUsers", gModuleName)
         End Try
     End Function
     ' Function Added for the frmApplicationIncome
@@ -2056,7 +2056,7 @@ Public Class dPickList
             Dim sQuery As String = " Select RegionDate from RegionDateMst where Englishdate = '" & GetDateStringForSQL(pDate) & "' "
             OpenDataTable(sQuery, GetRegiondate)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRegiondate", gModuleName)
+            Throw LANVOVEXError(ex, "GetRegiondate", gModuleName)
         End Try
     End Function
 
@@ -2070,7 +2070,7 @@ Public Class dPickList
                      " AND " & GetIsNullForSQL() & "(Status,0) <> 9 AND " & GetIsNullForSQL() & "(Authorised,0)=1 ORDER BY EmpCode "
             GetEmployeeList = OpenDataTable(sQuery, "EmpList")
         Catch ex As Exception
-            Throw VSTLError(ex, "GetEmployeeList", gModuleName)
+            Throw LANVOVEXError(ex, "GetEmployeeList", gModuleName)
         End Try
     End Function
 
@@ -2084,7 +2084,7 @@ Public Class dPickList
                      " AND " & GetIsNullForSQL() & "(O.Status,0) <> 9 AND " & GetIsNullForSQL() & "(O.Authorised,0)=1 ORDER BY O.EmpCode "
             GetEmployeeListForSignView = OpenDataTable(sQuery, "EmpList")
         Catch ex As Exception
-            Throw VSTLError(ex, "GetEmployeeList", gModuleName)
+            Throw LANVOVEXError(ex, "GetEmployeeList", gModuleName)
         End Try
     End Function
 
@@ -2095,7 +2095,7 @@ Public Class dPickList
             strQ = "select SM.SecurityId, c.Name as Description from SecurityMaster SM, Customer c where c.Code = sm.CustomerNo and " & GetIsNullForSQL() & "(sm.status,0)  = 0 "
             Return OpenDataTable(strQ)
         Catch ex As Exception
-            VSTLError(ex, "GetSecurityMaster", gModuleName)
+            LANVOVEXError(ex, "GetSecurityMaster", gModuleName)
         End Try
     End Function
 
@@ -2109,7 +2109,7 @@ Public Class dPickList
                         GetIsNullForSQL() & "(s.Status,0) <> 9  AND " & GetIsNullForSQL() & "(s.UsedAmount,0) = 0 ORDER BY s.SecurityId "
             GetSecurityMasterCorrList = OpenDataTable(sqlQuery)
         Catch ex As Exception
-            VSTLError(ex, "GetSecurityMasterCorrList", gModuleName)
+            LANVOVEXError(ex, "GetSecurityMasterCorrList", gModuleName)
         End Try
     End Function
     Public Function GetSecurityAdvocateName() As DataTable
@@ -2120,7 +2120,7 @@ Public Class dPickList
             strQ = "select Distinct(Valuev) From SecurityData where SecurityBaseCode = 25 and FieldNumber = 18 and Valuev is not null "
             OpenDataTable(strQ, GetSecurityAdvocateName)
         Catch ex As Exception
-            VSTLError(ex, "GetSecurityAdvocateName", gModuleName)
+            LANVOVEXError(ex, "GetSecurityAdvocateName", gModuleName)
         End Try
     End Function
     Public Function GetSecurityValuerName() As DataTable
@@ -2130,7 +2130,7 @@ Public Class dPickList
             sqlQuery = " select Distinct(Valuev) from SecurityData where SecurityBaseCode = 25  and FieldNumber = 21  and Valuev is not null "
             OpenDataTable(sqlQuery, GetSecurityValuerName)
         Catch ex As Exception
-            VSTLError(ex, "GetSecurityValuerName", gModuleName)
+            LANVOVEXError(ex, "GetSecurityValuerName", gModuleName)
         End Try
     End Function
     Public Function GetControllingBranchList(Optional ByVal pControllingGroup As Int16 = -99) As DataTable
@@ -2145,7 +2145,7 @@ Public Class dPickList
             End If
             OpenDataTable(sQuery, GetControllingBranchList)
         Catch ex As Exception
-            VSTLError(ex, "GetControllingBranchList", gModuleName)
+            LANVOVEXError(ex, "GetControllingBranchList", gModuleName)
         End Try
     End Function
 
@@ -2164,7 +2164,7 @@ Public Class dPickList
             " and (" & GetIsNullForSQL() & "(RemAmount,0) - " & GetIsNullForSQL() & "(UseAmount,0)) > 0 "
             OpenDataTable(strQ, GetLcMasterList)
         Catch ex As Exception
-            VSTLError(ex, "GetLcMasterList", gModuleName)
+            LANVOVEXError(ex, "GetLcMasterList", gModuleName)
         End Try
     End Function
 
@@ -2182,7 +2182,7 @@ Public Class dPickList
                         " AND " & GetIsNullForSQL() & "(a.Status,0) <> 9 ORDER BY a.acno "
             GetLoanSrNoList = OpenDataTable(sqlQuery)
         Catch ex As Exception
-            VSTLError(ex, "GetSecurityMasterCorrList", gModuleName)
+            LANVOVEXError(ex, "GetSecurityMasterCorrList", gModuleName)
         End Try
     End Function
 
@@ -2193,7 +2193,7 @@ Public Class dPickList
             sqlQuery = " Select Code,ResolutionDate,Description from SocietyResolutionMst where " & GetIsNullForSQL() & "(status,0) <> 9 "
             GetLoanResolutionList = OpenDataTable(sqlQuery)
         Catch ex As Exception
-            VSTLError(ex, "GetSecurityMasterCorrList", gModuleName)
+            LANVOVEXError(ex, "GetSecurityMasterCorrList", gModuleName)
         End Try
     End Function
 
@@ -2210,7 +2210,7 @@ Public Class dPickList
 
             GetParaentAppllicationForCards = OpenDataTable(sqlQuery)
         Catch ex As Exception
-            VSTLError(ex, "GetParaentAppllicationForCards", gModuleName)
+            LANVOVEXError(ex, "GetParaentAppllicationForCards", gModuleName)
         End Try
     End Function
 
@@ -2260,7 +2260,7 @@ Public Class dPickList
 
             GetInterBrData = OpenDataTable(sQuery)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetInterBrData", gModuleName)
+            Throw LANVOVEXError(ex, "GetInterBrData", gModuleName)
         End Try
     End Function
 
@@ -2271,7 +2271,7 @@ Public Class dPickList
             strQ = " Select Code, Name From Cities "
             Return OpenDataTable(strQ)
         Catch ex As Exception
-            VSTLError(ex, "GetCityForLocation", gModuleName)
+            LANVOVEXError(ex, "GetCityForLocation", gModuleName)
         End Try
     End Function
     Public Function GetCFAAccountList(ByVal mBranchCode As Integer, ByVal mAcType As Short, ByVal mIsBorrower As Boolean) As DataTable
@@ -2303,7 +2303,7 @@ Public Class dPickList
 
             Return OpenDataTable(strQ)
         Catch ex As Exception
-            VSTLError(ex, "GetCityForLocation", gModuleName)
+            LANVOVEXError(ex, "GetCityForLocation", gModuleName)
         End Try
     End Function
     Public Function GetDrawerName() As DataTable
@@ -2313,7 +2313,7 @@ Public Class dPickList
             strQ = " Select distinct DraweeName as DrawerName from ibc where  " & GetIsNullForSQL() & "(DraweeName,'') <> '' "
             Return OpenDataTable(strQ)
         Catch ex As Exception
-            VSTLError(ex, "GetCityForLocation", gModuleName)
+            LANVOVEXError(ex, "GetCityForLocation", gModuleName)
         End Try
     End Function
     Public Function GetAcceptorName() As DataTable
@@ -2323,7 +2323,7 @@ Public Class dPickList
             strQ = " SElect distinct AcceptorName as AcceptorName from ibc where  " & GetIsNullForSQL() & "(AcceptorName,'') <> '' "
             Return OpenDataTable(strQ)
         Catch ex As Exception
-            VSTLError(ex, "GetCityForLocation", gModuleName)
+            LANVOVEXError(ex, "GetCityForLocation", gModuleName)
         End Try
     End Function
 
@@ -2336,7 +2336,7 @@ Public Class dPickList
             Dim sQuery As String = " select * from " & GetTrnMonthTableName(pDate) & " where branchcode = " & pBrCode & " and trndate = '" & GetDateStringForSQL(pDate) & "' "
             GetAutoNoByDate = OpenDataTable(sQuery, "CheckSameTrn")
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAutoNoByDate", gModuleName)
+            Throw LANVOVEXError(ex, "GetAutoNoByDate", gModuleName)
         End Try
     End Function
 
@@ -2352,7 +2352,7 @@ Public Class dPickList
             GetBranchListForBudget = OpenDataTable(strSQL)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBranchListForBudget", gModuleName)
+            Throw LANVOVEXError(ex, "GetBranchListForBudget", gModuleName)
         End Try
     End Function
 
@@ -2362,7 +2362,7 @@ Public Class dPickList
             Dim sQuery As String = dbHelper.GetSelectQuery("CustomerGroupMaster")
             GetCustomerGroupList = OpenDataTable(sQuery)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCustomerGroupList", gModuleName)
+            Throw LANVOVEXError(ex, "GetCustomerGroupList", gModuleName)
         End Try
     End Function
 
@@ -2375,7 +2375,7 @@ Public Class dPickList
             sqlQuery &= " and CustomerNumber=" & lngCustID
             GetAcNoListByCustomerID = OpenDataTable(sqlQuery, "Accounts")
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcNoListByCustomerID", gModuleName)
+            Throw LANVOVEXError(ex, "GetAcNoListByCustomerID", gModuleName)
         End Try
     End Function
 
@@ -2387,7 +2387,7 @@ Public Class dPickList
             sQuery = "Select Bankcode as Code ,Name as BankName,City as BranchName from constituentbank where ismas = " & pIsForMas
             OpenDataTable(sQuery, GetMasBankList)
         Catch ex As Exception
-            VSTLError(ex, "GetMasBankList", gModuleName)
+            LANVOVEXError(ex, "GetMasBankList", gModuleName)
         End Try
     End Function
 
@@ -2399,7 +2399,7 @@ Public Class dPickList
             sqlQuery = " select Distinct(Valuev) from SecurityData where SecurityBaseCode = 2  and FieldNumber = 98 and Valuev is not null "
             OpenDataTable(sqlQuery, GetGoldSecurityValuerName)
         Catch ex As Exception
-            VSTLError(ex, "GetGoldSecurityValuerName", gModuleName)
+            LANVOVEXError(ex, "GetGoldSecurityValuerName", gModuleName)
         End Try
     End Function
     Public Function GetIBCDrawerName() As DataTable
@@ -2409,7 +2409,7 @@ Public Class dPickList
             strQ = " Select Code, Name as DrawerName From DrawerAcceptorMaster Where DrawerAcceptor = 1 "
             Return OpenDataTable(strQ)
         Catch ex As Exception
-            VSTLError(ex, "GetIBCDrawerName", gModuleName)
+            LANVOVEXError(ex, "GetIBCDrawerName", gModuleName)
         End Try
     End Function
     Public Function GetIBCAcceptorName() As DataTable
@@ -2419,7 +2419,7 @@ Public Class dPickList
             strQ = " Select Code, Name as AcceptorName From DrawerAcceptorMaster Where DrawerAcceptor = 2 "
             Return OpenDataTable(strQ)
         Catch ex As Exception
-            VSTLError(ex, "GetIBCAcceptorName", gModuleName)
+            LANVOVEXError(ex, "GetIBCAcceptorName", gModuleName)
         End Try
     End Function
     Public Function GETIBITREspondingList(ByVal mBrCode As Integer, ByVal mRespCRDR As Short, ByVal mIBITCode As Integer) As DataTable
@@ -2429,7 +2429,7 @@ Public Class dPickList
             strQ = " select IBITNO,Year,Amount,Favouring from ibit where status in (1,2) and ind = " & mRespCRDR & "  and authorised = 1 and refbranch = " & mBrCode & " and ibitcode = " & mIBITCode
             Return OpenDataTable(strQ)
         Catch ex As Exception
-            VSTLError(ex, "GETIBITREspondingList", gModuleName)
+            LANVOVEXError(ex, "GETIBITREspondingList", gModuleName)
         End Try
     End Function
     Public Function GetVendorList() As DataTable
@@ -2441,7 +2441,7 @@ Public Class dPickList
                    " from VendorMaster v left outer join Accounts a on v.SelfBankAcNo=a.acno where (v.status is null or v.status<>9)"
             Return OpenDataTable(strQ)
         Catch ex As Exception
-            VSTLError(ex, "GetVendorList", gModuleName)
+            LANVOVEXError(ex, "GetVendorList", gModuleName)
         End Try
     End Function
     Public Function GetTCBeneficiaryList() As DataTable
@@ -2452,7 +2452,7 @@ Public Class dPickList
                     " from TCBeneficiaryMaster  where (status is null or status<>9)"
             Return OpenDataTable(strQ)
         Catch ex As Exception
-            VSTLError(ex, "GetTCBeneficiaryList", gModuleName)
+            LANVOVEXError(ex, "GetTCBeneficiaryList", gModuleName)
         End Try
     End Function
     Public Function GetEmployerList() As DataTable
@@ -2463,7 +2463,7 @@ Public Class dPickList
                     " from EmployerMaster e left outer join cities c on e.EmployerCity=c.code"
             Return OpenDataTable(strQ)
         Catch ex As Exception
-            VSTLError(ex, "GetEmployerList", gModuleName)
+            LANVOVEXError(ex, "GetEmployerList", gModuleName)
         End Try
     End Function
 
@@ -2472,7 +2472,7 @@ Public Class dPickList
             Dim sQuery As String = "Select Code,NodeAddress,Attached From Terminals"
             GetTerminalList = OpenDataTable(sQuery)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTerminalList", gModuleName)
+            Throw LANVOVEXError(ex, "GetTerminalList", gModuleName)
         End Try
     End Function
 
@@ -2483,7 +2483,7 @@ Public Class dPickList
             strCustomer = " select Custno,ClientName from dpclientmaster where authorised = 1 and " & GetIsNullForSQL() & "(status,0) <> 9 order by ClientId"
             OpenDataTable(strCustomer, GetDepositoryCustomer)
         Catch ex As Exception
-            VSTLError(ex, "GetDepositoryCustomer", gModuleName)
+            LANVOVEXError(ex, "GetDepositoryCustomer", gModuleName)
         End Try
     End Function
 
@@ -2494,7 +2494,7 @@ Public Class dPickList
             strQ = " select a.Custno, b.Name  from PMmaster a, customer b where a.custno = b.code and a.authorised = 1 order by a.custno"
             OpenDataTable(strQ, GetPortfolioCustomer)
         Catch ex As Exception
-            VSTLError(ex, "GetPortfolioCustomer", gModuleName)
+            LANVOVEXError(ex, "GetPortfolioCustomer", gModuleName)
         End Try
     End Function
     Public Function GetFundSupportersList() As DataTable
@@ -2504,7 +2504,7 @@ Public Class dPickList
             strQ = " select Code, Descr from FundSupporter"
             OpenDataTable(strQ, GetFundSupportersList)
         Catch ex As Exception
-            VSTLError(ex, "GetFundSupportersList", gModuleName)
+            LANVOVEXError(ex, "GetFundSupportersList", gModuleName)
         End Try
     End Function
 End Class

@@ -12,7 +12,7 @@ Public Class dPowerOfAttorneyPhotoSign
                                    " FROM PowerOfAttorneyPhotoSign WHERE Auto = " & Auto & " AND " & GetIsNullForSQL & "(Status,0) <> 9 "
             GetRecord = OpenDataTable(sqlstr, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -22,7 +22,7 @@ Public Class dPowerOfAttorneyPhotoSign
                                    " FROM PowerOfAttorneyPhotoSign WHERE PowerOfAttorneyAuto = " & PowerOfAttorneyAuto & " AND " & GetIsNullForSQL & "(Status,0) <> 9 and branchcode = " & mBranchCode
             GetRecordByPowerOfAttorneyAuto = OpenDataTable(sqlstr, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -40,7 +40,7 @@ Public Class dPowerOfAttorneyPhotoSign
             Next
             InsertUpdateRecord = UpdateDataTable(dt)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
 
     End Function
@@ -52,7 +52,7 @@ Public Class dPowerOfAttorneyPhotoSign
             If dt.Rows(0).IsNull(0) Then GetNextAuto = 1 : Exit Function
             GetNextAuto = dt.Rows(0).Item(0) + 1
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetNextAuto", gModuleName)
         Finally
             dt = Nothing
         End Try
@@ -85,7 +85,7 @@ Public Class dPowerOfAttorneyPhotoSign
             mSql = mSql & mSqlN
             GetUnAuthorisedList = OpenDataTable(mSql, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -100,7 +100,7 @@ Public Class dPowerOfAttorneyPhotoSign
             If pLimit <> 0 Then sqlstr = sqlstr & " and a.limit >= " & pLimit
             GetPhotoSignByAcNo = OpenDataTable(sqlstr, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPhotoSignByAcNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetPhotoSignByAcNo", gModuleName)
         End Try
     End Function
 End Class

@@ -27,7 +27,7 @@ Public Class dProcessLock
                           " Where d.Branchcode=" & BranchID & " And (d.Status is null or d.Status = 0) ")
             Return OpenDataTable(sqlstr.ToString, "")
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForUnlock", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForUnlock", gModuleName)
         Finally
             sqlstr.Length = 0
             sqlstr = Nothing
@@ -50,7 +50,7 @@ Public Class dProcessLock
             GetClearingRecordCountPosting_Credit = ExecuteScalar(sqlstr.ToString)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetClearingRecordCountPosting_Credit", gModuleName)
+            Throw LANVOVEXError(ex, "GetClearingRecordCountPosting_Credit", gModuleName)
         Finally
             sqlstr.Length = 0
             sqlstr = Nothing
@@ -69,7 +69,7 @@ Public Class dProcessLock
             End If
             UpdateProcessToUnLock = True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateProcessToUnLock", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateProcessToUnLock", gModuleName)
         End Try
     End Function
 

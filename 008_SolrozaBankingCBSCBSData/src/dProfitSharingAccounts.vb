@@ -37,7 +37,7 @@ Public Class dProfitSharingAccounts : Inherits DataCommon
             Return OpenDataTable(sSelect, dt, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
 
         End Try
 
@@ -70,7 +70,7 @@ Public Class dProfitSharingAccounts : Inherits DataCommon
             Return bResult
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
 
     End Function
@@ -89,7 +89,7 @@ Public Class dProfitSharingAccounts : Inherits DataCommon
             Return OpenDataTable(sSelect, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
 
         End Try
 
@@ -109,7 +109,7 @@ Public Class dProfitSharingAccounts : Inherits DataCommon
             Return OpenDataTable(sSelect, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
 
         End Try
 
@@ -134,7 +134,7 @@ Public Class dProfitSharingAccounts : Inherits DataCommon
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteRecord", gModuleName)
+            Throw LANVOVEXError(ex, "DeleteRecord", gModuleName)
         End Try
 
     End Function

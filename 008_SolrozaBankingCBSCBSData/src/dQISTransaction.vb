@@ -33,7 +33,7 @@ Public Class dQISTransaction
 
       GetRecord = OpenDataTable(sSQL, TableName, True)
     Catch exp As Exception
-      Throw VSTLError(exp, "GetRecord", gModuleName, True)
+      Throw LANVOVEXError(exp, "GetRecord", gModuleName, True)
     End Try
   End Function
 
@@ -46,7 +46,7 @@ Public Class dQISTransaction
     Try
       InsertUpdateRecord = UpdateDataTable(rs, True)
     Catch exp As Exception
-      Throw VSTLError(exp, "InsertUpdateRecord", gModuleName, True)
+      Throw LANVOVEXError(exp, "InsertUpdateRecord", gModuleName, True)
     End Try
 
   End Function
@@ -72,7 +72,7 @@ Public Class dQISTransaction
 
       GetListForTransaction = OpenDataTable(sSQL, TableName, True)
     Catch exp As Exception
-      Throw VSTLError(exp, "GetListForTransaction", gModuleName, True)
+      Throw LANVOVEXError(exp, "GetListForTransaction", gModuleName, True)
     End Try
   End Function
 #End Region
@@ -117,7 +117,7 @@ Public Class dQISTransaction
       GetListForAuthorisation = OpenDataTable(sSelGrpSQL, TableName, True)
 
     Catch exp As Exception
-      Throw VSTLError(exp, "GetListForAuthorisation", gModuleName, True)
+      Throw LANVOVEXError(exp, "GetListForAuthorisation", gModuleName, True)
     End Try
   End Function
 

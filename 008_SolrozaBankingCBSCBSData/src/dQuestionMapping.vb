@@ -25,7 +25,7 @@ Public Class dQuestionMapping
 
             Return OpenDataTable(sSelectQuery, tablename, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -47,7 +47,7 @@ Public Class dQuestionMapping
 
             Return UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -65,7 +65,7 @@ Public Class dQuestionMapping
             tempTable = OpenDataTable(mQuery, tablename, True)
             Return tempTable.Rows(0)("Auto")
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAutoNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAutoNo", gModuleName, True)
         End Try
     End Function
 
@@ -81,7 +81,7 @@ Public Class dQuestionMapping
             Return OpenDataTable(mQuery, tablename, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 End Class

@@ -62,7 +62,7 @@ Public Class dRDAgent
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
 
         End Try
 
@@ -83,7 +83,7 @@ Public Class dRDAgent
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
 
         End Try
 
@@ -133,7 +133,7 @@ Public Class dRDAgent
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
 
         End Try
 
@@ -208,7 +208,7 @@ Public Class dRDAgent
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetUnAuthorisedList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedList", gModuleName, True)
 
         End Try
 
@@ -240,7 +240,7 @@ Public Class dRDAgent
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "UpdateDetailsThruEntryGen", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateDetailsThruEntryGen", gModuleName, True)
 
         End Try
 
@@ -272,7 +272,7 @@ Public Class dRDAgent
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "AutoNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "AutoNo", gModuleName, True)
 
         End Try
     End Function
@@ -304,7 +304,7 @@ Public Class dRDAgent
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
 
         End Try
     End Function
@@ -342,7 +342,7 @@ Public Class dRDAgent
 
             mDataTable = Nothing
 
-            Throw VSTLError(ex, "GetOnlyAcName", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetOnlyAcName", gModuleName, True)
 
         End Try
 
@@ -377,7 +377,7 @@ Public Class dRDAgent
 
             mDataTable = Nothing
 
-            Throw VSTLError(ex, "GetOnlyAcName", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetOnlyAcName", gModuleName, True)
 
         End Try
 
@@ -412,7 +412,7 @@ Public Class dRDAgent
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetOnlyAcName", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetOnlyAcName", gModuleName, True)
 
         End Try
 
@@ -470,7 +470,7 @@ Public Class dRDAgent
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetListMergeCodeName", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListMergeCodeName", gModuleName, True)
 
         End Try
 
@@ -501,7 +501,7 @@ Public Class dRDAgent
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsLoginIdExists", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsLoginIdExists", gModuleName, True)
         End Try
 
     End Function
@@ -526,7 +526,7 @@ Public Class dRDAgent
             Return mDataTable
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByLoginId", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByLoginId", gModuleName, True)
         End Try
     End Function
 
@@ -552,7 +552,7 @@ Public Class dRDAgent
             Return mDataTable
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAgentDetail", "dUsers", True)
+            Throw LANVOVEXError(ex, "GetAgentDetail", "dUsers", True)
         End Try
 
     End Function
@@ -573,7 +573,7 @@ Public Class dRDAgent
             Return mDataTable
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAllAgent", "dDailyAgent", True)
+            Throw LANVOVEXError(ex, "GetAllAgent", "dDailyAgent", True)
         End Try
     End Function
 
@@ -600,7 +600,7 @@ Public Class dRDAgent
                 Return CDbl(mScalarValue)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLoanAcNoForRD", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetLoanAcNoForRD", gModuleName, True)
         Finally
             mScalarValue = Nothing
         End Try

@@ -47,7 +47,7 @@ Public Class dRDOtherDet
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
 
         End Try
 
@@ -65,7 +65,7 @@ Public Class dRDOtherDet
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
 
         End Try
 
@@ -92,7 +92,7 @@ Public Class dRDOtherDet
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "updateAmountForTrn", gModuleName, True)
+            Throw LANVOVEXError(ex, "updateAmountForTrn", gModuleName, True)
         End Try
     End Function
 

@@ -45,7 +45,7 @@ Public Class dREPORate
             Return tblPLR
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
 
         End Try
     End Function
@@ -55,7 +55,7 @@ Public Class dREPORate
             Return UpdateDataTable(rs, True)
         Catch ex As Exception
 
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
 
         End Try
     End Function
@@ -75,7 +75,7 @@ Public Class dREPORate
             rsCommon = OpenDataTable(strQuery, TableName, True)
             Return rsCommon
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByDateCondition", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByDateCondition", gModuleName, True)
         End Try
     End Function
 
@@ -112,7 +112,7 @@ Public Class dREPORate
             Return OpenDataTable(strQuery, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
 
     End Function
@@ -149,7 +149,7 @@ Public Class dREPORate
             Return OpenDataTable(strQuery, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 
@@ -193,7 +193,7 @@ Public Class dREPORate
             Return rs
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthorisation", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForAuthorisation", gModuleName, True)
         End Try
 
     End Function
@@ -220,7 +220,7 @@ Public Class dREPORate
             Return rsCommon
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCurrentValidPLRList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCurrentValidPLRList", gModuleName, True)
 
         End Try
     End Function
@@ -248,7 +248,7 @@ Public Class dREPORate
             Return OpenDataTable(strQuery, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDescForPatternNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetDescForPatternNo", gModuleName, True)
         End Try
 
     End Function
@@ -271,7 +271,7 @@ Public Class dREPORate
             Return OpenDataTable(strQuery, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAllRecordForPatternNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAllRecordForPatternNo", gModuleName, True)
         End Try
     End Function
 
@@ -292,7 +292,7 @@ Public Class dREPORate
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckDuplicate", gModuleName, True)
+            Throw LANVOVEXError(ex, "CheckDuplicate", gModuleName, True)
 
         End Try
     End Function
@@ -315,7 +315,7 @@ Public Class dREPORate
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckDuplicate", gModuleName, True)
+            Throw LANVOVEXError(ex, "CheckDuplicate", gModuleName, True)
 
         End Try
     End Function

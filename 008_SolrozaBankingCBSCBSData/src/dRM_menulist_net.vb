@@ -83,7 +83,7 @@ Public Class dRM_menulist_net
             dt.AcceptChanges()
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAllMenus", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAllMenus", gModuleName, True)
         End Try
 
     End Function
@@ -92,7 +92,7 @@ Public Class dRM_menulist_net
         Try
             Return Me.OpenDataTable("SELECT * FROM RM_menulist_net WHERE Code=" & MenuID, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMenu", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetMenu", gModuleName, True)
         End Try
 
     End Function
@@ -100,7 +100,7 @@ Public Class dRM_menulist_net
         Try
             Return Me.OpenDataTable("SELECT * FROM RM_menulist_net WHERE ParentCode=" & ParentCode, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMenu", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetMenu", gModuleName, True)
         End Try
 
     End Function
@@ -127,7 +127,7 @@ Public Class dRM_menulist_net
             rs = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsFunctionAllow", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsFunctionAllow", gModuleName, True)
         End Try
     End Function
 
@@ -142,7 +142,7 @@ Public Class dRM_menulist_net
             rs = OpenDataTable(SQL, TableName, True)
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRsForMenuEn_Disable", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRsForMenuEn_Disable", gModuleName, True)
         End Try
 
     End Function
@@ -163,7 +163,7 @@ Public Class dRM_menulist_net
             '************* Code to generate query string stop 
             Return OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -185,7 +185,7 @@ Public Class dRM_menulist_net
             Return UpdateDataTable(rs, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -235,7 +235,7 @@ Public Class dRM_menulist_net
             End If
             Return tmpAlphaCode
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAlphacCode", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAlphacCode", gModuleName, True)
         End Try
     End Function
 
@@ -254,7 +254,7 @@ Public Class dRM_menulist_net
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckDuplicateAlphaCode", gModuleName, True)
+            Throw LANVOVEXError(ex, "CheckDuplicateAlphaCode", gModuleName, True)
         End Try
     End Function
 
@@ -272,7 +272,7 @@ Public Class dRM_menulist_net
             End If
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateAlphaCode", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateAlphaCode", gModuleName, True)
         End Try
     End Function
 #End Region

@@ -17,7 +17,7 @@ Public Class dRTGSOutTransactions
             sql = "select * from rtgsouttransactions where 1=2"
             Return OpenDataTable(sql, "RTGSOutTransactions", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDataTableForInsert", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetDataTableForInsert", gModuleName, True)
         End Try
     End Function
     Public Function GetRecord(ByVal pBranchCode As Integer, ByVal pBranchRefNo As Long) As DataTable
@@ -27,7 +27,7 @@ Public Class dRTGSOutTransactions
             sql = "select * from rtgsouttransactions where branchcode=" & pBranchCode & " and branchrefno=" & pBranchRefNo
             Return OpenDataTable(sql, "RTGSOutTransactions", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     Public Function GetRecordForDisplay(ByVal pBranchCode As Integer, ByVal pBranchRefNo As Long) As DataTable
@@ -50,7 +50,7 @@ Public Class dRTGSOutTransactions
             sql &= " from rtgsouttransactions r  inner join accounts a on r.dracno=a.acno  inner join rtgsbankmaster rm on r.recbankcode=rm.bankcode  left outer join accounts ar on r.RefAcNo=ar.acno  where r.branchcode=" & pBranchCode & " and r.branchrefno=" & pBranchRefNo
             Return OpenDataTable(sql, "RTGSOutTransactions", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForDisplay", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordForDisplay", gModuleName, True)
         End Try
     End Function
 
@@ -71,7 +71,7 @@ Public Class dRTGSOutTransactions
                 Return dblCurrent + 1
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextReferenceNumber", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNextReferenceNumber", gModuleName, True)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef dt As DataTable) As Boolean
@@ -87,7 +87,7 @@ Public Class dRTGSOutTransactions
             End If
             Return UpdateDataTable(dt)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -127,7 +127,7 @@ Public Class dRTGSOutTransactions
             poutRTGSAcName = dtCommitData.Rows(0).Item("Name").ToString.Trim
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidRTGSOutAcno", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsValidRTGSOutAcno", gModuleName, True)
         Finally
             If dtCommitData IsNot Nothing Then
                 dtCommitData.Clear()
@@ -176,7 +176,7 @@ Public Class dRTGSOutTransactions
             Return OpenDataTable(pStrSQL, "AuthoList", True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthorisation", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForAuthorisation", gModuleName, True)
         Finally
             ' dt holds the branch record here. The returned list is a separate table, so disposing
             ' dt does not affect it.
@@ -205,7 +205,7 @@ Public Class dRTGSOutTransactions
             End If
             Return OpenDataTable(strSQL, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordsForMessages", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordsForMessages", gModuleName, True)
         Finally
 
         End Try
@@ -230,7 +230,7 @@ Public Class dRTGSOutTransactions
 
             Return OpenDataTable(Sql, "RTGSOutTransactions", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBranchRefNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetBranchRefNo", gModuleName, True)
         End Try
     End Function
     Public Function GetUnApprovedTransactions() As DataTable
@@ -241,7 +241,7 @@ Public Class dRTGSOutTransactions
                      " where " & GetIsNullForSQL() & "(R.Authorised, 0) = 1 And " & GetIsNullForSQL() & "(R.Approved, 0) = 0 And " & GetIsNullForSQL() & "(R.Status, 0) = 0"
             Return OpenDataTable(strSQL, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnApprovedTransactions", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUnApprovedTransactions", gModuleName, True)
         End Try
     End Function
 
@@ -277,7 +277,7 @@ Public Class dRTGSOutTransactions
 
             Return OpenDataTable(strSql, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetReturnList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetReturnList", gModuleName, True)
         End Try
     End Function
     Public Function GetRecordReturnAuthorisedRecord(ByVal BranchCode As Long) As DataTable
@@ -293,7 +293,7 @@ Public Class dRTGSOutTransactions
                " Order by a.Trndate "
             Return OpenDataTable(Sql, "CashierAccounts", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordAuthorisedRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordAuthorisedRecord", gModuleName, True)
         End Try
 
 
@@ -313,7 +313,7 @@ Public Class dRTGSOutTransactions
               " Order by a.Trndate "
             Return OpenDataTable(Sql, "CashierAccounts", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordAuthorisedRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordAuthorisedRecord", gModuleName, True)
         End Try
 
 
@@ -337,7 +337,7 @@ Public Class dRTGSOutTransactions
           " tabl order by codeno"
             Return OpenDataTable(strSql, "MessageReason", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRemarkData", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRemarkData", gModuleName, True)
         End Try
 
     End Function
@@ -353,7 +353,7 @@ Public Class dRTGSOutTransactions
             pacno = IIf(Not IsNumeric(pOtherCustGLACNo), 0, pOtherCustGLACNo)
             Return pacno
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordBankBrName", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordBankBrName", gModuleName, True)
         End Try
     End Function
     Public Function GetRTGSMinimumAmount() As Double
@@ -368,7 +368,7 @@ Public Class dRTGSOutTransactions
             pAmount = IIf(Not IsNumeric(pRTGSMinimumAmount), 0, pRTGSMinimumAmount)
             Return pAmount
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRTGSMinimumAmount", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRTGSMinimumAmount", gModuleName, True)
         End Try
     End Function
     Public Function GetRTGSParameter(ByVal pBranchCode As Integer, ByVal pWorkingDate As Object) As DataTable
@@ -403,7 +403,7 @@ Public Class dRTGSOutTransactions
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckClassIIIExpDate", gModuleName, True)
+            Throw LANVOVEXError(ex, "CheckClassIIIExpDate", gModuleName, True)
         End Try
 
     End Function
@@ -419,7 +419,7 @@ Public Class dRTGSOutTransactions
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRTGSType", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRTGSType", gModuleName, True)
         End Try
 
     End Function
@@ -440,7 +440,7 @@ Public Class dRTGSOutTransactions
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetChargesPattern", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetChargesPattern", gModuleName, True)
         End Try
     End Function
 
@@ -457,7 +457,7 @@ Public Class dRTGSOutTransactions
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckRTGSHoliday", gModuleName, True)
+            Throw LANVOVEXError(ex, "CheckRTGSHoliday", gModuleName, True)
         End Try
 
     End Function
@@ -484,7 +484,7 @@ Public Class dRTGSOutTransactions
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ValidateChequeNumber", gModuleName, True)
+            Throw LANVOVEXError(ex, "ValidateChequeNumber", gModuleName, True)
         End Try
 
 
@@ -501,7 +501,7 @@ Public Class dRTGSOutTransactions
             Return ExecuteQuery(strSql, True, 180)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ValidateChequeNumber", gModuleName, True)
+            Throw LANVOVEXError(ex, "ValidateChequeNumber", gModuleName, True)
         End Try
 
 

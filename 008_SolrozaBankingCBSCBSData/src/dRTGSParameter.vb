@@ -28,7 +28,7 @@ Public Class dRTGSParameter
             Return OpenDataTable(sQuery, TableName, True)
 
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -51,7 +51,7 @@ Public Class dRTGSParameter
             Return UpdateDataTable(dt, True)
 
         Catch Excep As Exception
-            Throw VSTLError(Excep, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(Excep, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -63,7 +63,7 @@ Public Class dRTGSParameter
             sQuery = "Update RTGSPARAMETER set Status = 9 where Status = 0"
             Return ExecuteQuery(sQuery, True, 180)
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetRecord", gModuleName, True)
         End Try
     End Function
     Public Function getPararentAccount() As Long
@@ -82,7 +82,7 @@ Public Class dRTGSParameter
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "getPararentAccount", gModuleName, True)
+            Throw LANVOVEXError(ex, "getPararentAccount", gModuleName, True)
         End Try
     End Function
 

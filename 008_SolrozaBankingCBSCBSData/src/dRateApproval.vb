@@ -93,7 +93,7 @@ Public Class dRateApproval
             Return iAutoId
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateRateChangeRequest", gModuleName, True)
+            Throw LANVOVEXError(ex, "GenerateRateChangeRequest", gModuleName, True)
         End Try
     End Function
 
@@ -119,7 +119,7 @@ Public Class dRateApproval
         Catch ex As Exception
             ' pErrorMessage is set only on this path and keeps its last value between calls.
             pErrorMessage = ex.Message
-            Throw VSTLError(ex, "ApproveRateChangeRequest", gModuleName, True)
+            Throw LANVOVEXError(ex, "ApproveRateChangeRequest", gModuleName, True)
         End Try
     End Function
 
@@ -129,7 +129,7 @@ Public Class dRateApproval
             Dim sSQL As String = "SELECT AutoId,TrnDate,AcNo,PartyName,SuggestedBuyingRate,ApprovRate,AuthRemarks,Status,AuthoInd FROM FRateApproval"
             GetRateApproveReqStatus = OpenDataTable(sSQL, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRateApproveReqStatus", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRateApproveReqStatus", gModuleName, True)
         End Try
     End Function
 
@@ -137,7 +137,7 @@ Public Class dRateApproval
         Try
             Return UpdateDataTable(pdtMain)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -147,7 +147,7 @@ Public Class dRateApproval
             If sQuery = "" Then sQuery = "SELECT * From " & TableName & " where Autoid= " & pAuto
             Return OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -163,7 +163,7 @@ Public Class dRateApproval
             sSQL += " order by autoid"
             GetListForAuthorisation = OpenDataTable(sSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthorisation", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForAuthorisation", gModuleName, True)
         End Try
     End Function
 
@@ -172,10 +172,10 @@ Public Class dRateApproval
         Try
             sSQL = "select OprUserId from " & TableName & " where autoid  = " & pAutoId & ""
             ' CInt needs the stored OprUserId to be numeric text. Otherwise the conversion fails
-            ' and is rethrown through VSTLError.
+            ' and is rethrown through LANVOVEXError.
             GetOperatorId = CInt(ExecuteScalar(sSQL, True))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOperatorId", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetOperatorId", gModuleName, True)
         End Try
     End Function
 End Class

@@ -118,7 +118,7 @@ Public Class dReceiptPayment
             End If
             Return dtMain
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -141,7 +141,7 @@ Public Class dReceiptPayment
                 Return Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDetail", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetDetail", gModuleName, True)
         End Try
     End Function
 
@@ -160,7 +160,7 @@ Public Class dReceiptPayment
             Call ExecuteQuery(strSql, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -175,7 +175,7 @@ Public Class dReceiptPayment
             End If
             Return lFound
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteFunction", gModuleName, True)
+            Throw LANVOVEXError(ex, "DeleteFunction", gModuleName, True)
         End Try
     End Function
 
@@ -216,7 +216,7 @@ Public Class dReceiptPayment
                 Return dtAutoNo.Rows(0)("AutoNo") + 1
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextAutoNo", "DataCommon", True)
+            Throw LANVOVEXError(ex, "GetNextAutoNo", "DataCommon", True)
         Finally
             dtAutoNo = Nothing
         End Try
@@ -258,7 +258,7 @@ Public Class dReceiptPayment
                 Return dtAutoNo.Rows(0)("SrNo") + 1
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLastNo", "DataCommon", True)
+            Throw LANVOVEXError(ex, "GetLastNo", "DataCommon", True)
         Finally
             dtAutoNo = Nothing
         End Try
@@ -300,7 +300,7 @@ Public Class dReceiptPayment
                 Return dtAutoNo.Rows(0)("SrNo") + 1
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextAutoNo", "DataCommon", True)
+            Throw LANVOVEXError(ex, "GetNextAutoNo", "DataCommon", True)
         Finally
             dtAutoNo = Nothing
         End Try
@@ -351,7 +351,7 @@ Public Class dReceiptPayment
                 Return dt
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCashDetail", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCashDetail", gModuleName, True)
         End Try
     End Function
 
@@ -372,7 +372,7 @@ Public Class dReceiptPayment
             dt = OpenDataTable(strSql, CashTableName, True)
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCash", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCash", gModuleName, True)
         End Try
     End Function
 
@@ -390,7 +390,7 @@ Public Class dReceiptPayment
                 Return Convert.ToDouble(s.ToString.Trim)
             End If
         Catch ex As Exception
-            VSTLError(ex, "DataCommon", "GetDoubleValue", True)
+            LANVOVEXError(ex, "DataCommon", "GetDoubleValue", True)
             Throw ex
         End Try
     End Function
@@ -438,7 +438,7 @@ Public Class dReceiptPayment
             Return OpenDataTable(strSql, "", True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPartyDetails", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetPartyDetails", gModuleName, True)
         End Try
     End Function
 
@@ -455,7 +455,7 @@ Public Class dReceiptPayment
             pVal = ExecuteScalar(strSql, True)
             Return IIf(IsNumeric(pVal) = False, 0, pVal)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCrossRate", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCrossRate", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -470,7 +470,7 @@ Public Class dReceiptPayment
             pVal = ExecuteScalar(strSql, True)
             Return IIf(IsNumeric(pVal) = False, 0, pVal)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCrossRate", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCrossRate", gModuleName, True)
         End Try
     End Function
 
@@ -483,7 +483,7 @@ Public Class dReceiptPayment
             strSql = "select " & GetIsNullForSQL() & "(notrate,0) from Currency where upper(Code) = '" & SqlText(pCurrencyCode.Trim.ToUpper) & "'"
             Return getDoubleValue(ExecuteScalar(strSql, True))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCBSCurrencyRate", "DataCommon", True)
+            Throw LANVOVEXError(ex, "GetCBSCurrencyRate", "DataCommon", True)
         End Try
     End Function
 
@@ -519,7 +519,7 @@ Public Class dReceiptPayment
 
             Return OpenDataTable(strSql, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRateApprovalData", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRateApprovalData", gModuleName, True)
         End Try
     End Function
 
@@ -532,7 +532,7 @@ Public Class dReceiptPayment
             strSql = "SELECT MAX(Denomination) as MaxDenomination  FROM DenoParameters where CurrencyCode = '" & SqlText(pCurrencyCode) & "'"
             Return ExecuteScalar(strSql, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMaxDenomination", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetMaxDenomination", gModuleName, True)
         End Try
     End Function
 
@@ -559,7 +559,7 @@ Public Class dReceiptPayment
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckControl", gModuleName, True)
+            Throw LANVOVEXError(ex, "CheckControl", gModuleName, True)
         End Try
     End Function
 
@@ -567,7 +567,7 @@ Public Class dReceiptPayment
         Try
             Return UpdateDataTable(dt)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateData", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateData", gModuleName, True)
         End Try
     End Function
 
@@ -588,7 +588,7 @@ Public Class dReceiptPayment
                      " order by r.refno"
             Return OpenDataTable(strSql, "AuthoList", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthorisation", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForAuthorisation", gModuleName, True)
         End Try
     End Function
 
@@ -597,7 +597,7 @@ Public Class dReceiptPayment
             strSql = "select MoneyExchangePoolAcNo from currency where code  = '" & SqlText(pCurrencyCode) & "'"
             Return ExecuteScalar(strSql, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMoneyExchangePoolAcNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetMoneyExchangePoolAcNo", gModuleName, True)
         End Try
     End Function
 
@@ -640,7 +640,7 @@ Public Class dReceiptPayment
             End If
             Return OpenDataTable(strSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByChargeId", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListByChargeId", gModuleName, True)
         End Try
     End Function
 
@@ -716,7 +716,7 @@ Public Class dReceiptPayment
             ' accepted.
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "ValidateRatewithPattern", gModuleName, True)
+            Throw LANVOVEXError(ex, "ValidateRatewithPattern", gModuleName, True)
         Finally
             If Not pDt Is Nothing Then
                 If pDt.Rows.Count > 0 Then
@@ -775,7 +775,7 @@ Public Class dReceiptPayment
             End If
             Return pRate
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPatternWiseRate", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetPatternWiseRate", gModuleName, True)
         Finally
             If Not pDt Is Nothing Then
                 If pDt.Rows.Count > 0 Then
@@ -797,7 +797,7 @@ Public Class dReceiptPayment
 
             Return OpenDataTable(strSql, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRateChangeData", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRateChangeData", gModuleName, True)
         End Try
     End Function
 
@@ -837,7 +837,7 @@ Public Class dReceiptPayment
             End If
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetReceiptPringingData", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetReceiptPringingData", gModuleName, True)
         End Try
     End Function
 End Class

@@ -31,7 +31,7 @@ Public Class dRunningNumbers
          Return OpenDataTable(strQuery, TableName, True)
 
       Catch Excep As Exception
-         Throw VSTLError(Excep, "GetRecord", gModuleName, True)
+         Throw LANVOVEXError(Excep, "GetRecord", gModuleName, True)
       End Try
    End Function
 
@@ -39,7 +39,7 @@ Public Class dRunningNumbers
       Try
          Return UpdateDataTable(rs, True)
       Catch Excep As Exception
-         Throw VSTLError(Excep, "InsertUpdateRecord", gModuleName, True)
+         Throw LANVOVEXError(Excep, "InsertUpdateRecord", gModuleName, True)
       End Try
    End Function
 

@@ -9,7 +9,7 @@ Partial Public Class dSTRCashTransfer
     Public Function GetCBSBRC(ByVal pDate As Object, ByVal pFBr As Integer, ByVal pTBr As Integer, Optional ByRef dtCSV As DataTable = Nothing) As DataTable
         Try
             ' The string is split as "year|month", with the year first. A value without "|" throws
-            ' on the index and is rethrown through VSTLError.
+            ' on the index and is rethrown through LANVOVEXError.
             Dim sMonYear As String = GetMonYearForDate(pDate)
             Dim smonths = Split(sMonYear, "|")
             Dim sYear As String = smonths(0)
@@ -156,7 +156,7 @@ Partial Public Class dSTRCashTransfer
             Return OpenDataTable(sSQL, "", True)
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetCBSBRC", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetCBSBRC", gModuleName, True)
         Finally
         End Try
     End Function
@@ -389,7 +389,7 @@ Partial Public Class dSTRCashTransfer
             Return OpenDataTable(sSQL, "", True)
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetCBSACC", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetCBSACC", gModuleName, True)
         Finally
         End Try
     End Function

@@ -384,7 +384,7 @@ EndMe:
             Return GetCBSTRNNew
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCBSTRNNew", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCBSTRNNew", gModuleName, True)
         Finally
             ' This runs on success, on the early Return and on failure. Errors from the drops are
             ' ignored so they cannot replace the result or the original exception.

@@ -167,7 +167,7 @@ Partial Public Class dSTRCashTransfer
             GetCBSBRCNEW = OpenDataTable(mSQL, "", True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCBSBRCNEW", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCBSBRCNEW", gModuleName, True)
         Finally
         End Try
 
@@ -466,7 +466,7 @@ Partial Public Class dSTRCashTransfer
             GetCBSACCNEW = OpenDataTable(mSQL, "", True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCBSACCNEW", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCBSACCNEW", gModuleName, True)
         Finally
         End Try
 

@@ -452,8 +452,8 @@ Partial Public Class dSTRCashTransfer
 
         Catch ex As Exception
             ' Every failure, including SQL errors from the generated statements, is re-raised
-            ' through VSTLError with the function name and gModuleName.
-            Throw VSTLError(ex, "GetCBSINPNEW", gModuleName, True)
+            ' through LANVOVEXError with the function name and gModuleName.
+            Throw LANVOVEXError(ex, "GetCBSINPNEW", gModuleName, True)
         Finally
         End Try
 

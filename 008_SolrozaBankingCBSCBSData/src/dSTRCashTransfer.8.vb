@@ -308,7 +308,7 @@ Partial Public Class dSTRCashTransfer
             ' ARFLPE contents.
             GetCBSLPENEW = OpenDataTable(mStrSql, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCBSLPENEW", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCBSLPENEW", gModuleName, True)
         Finally
         End Try
     End Function
@@ -324,7 +324,7 @@ Partial Public Class dSTRCashTransfer
         Dim mstrmonyr As String
         Dim mClientName As String
         ' This object is created outside the Try, so an error here is not wrapped by
-        ' VSTLError. Its client name is used only on SQL Server.
+        ' LANVOVEXError. Its client name is used only on SQL Server.
         Dim obj As New Solroza.General.NewHeader(Solroza.General.NewHeader.Products.Banking, System.AppDomain.CurrentDomain.BaseDirectory)
 
         Try
@@ -441,7 +441,7 @@ Partial Public Class dSTRCashTransfer
 
             GetCBSCBANEW = OpenDataTable(mStrSql, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCBSCBANEW", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCBSCBANEW", gModuleName, True)
         Finally
             ' The rows are already in the returned DataTable, so ARFCBA is dropped on success
             ' and on failure alike.

@@ -380,7 +380,7 @@ Public Partial Class dSTRCashTransfer
 
         Catch ex As Exception
             ' Wraps the error with the method and module name before rethrowing.
-            Throw VSTLError(ex, "GetCBSTRN", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCBSTRN", gModuleName, True)
 
         Finally
             ' Runs on every exit, including the early return of insert passes. Errors are

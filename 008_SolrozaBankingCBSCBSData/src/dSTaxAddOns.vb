@@ -17,7 +17,7 @@ Public Class dSTaxAddOns
 
             Return OpenDataTable(SQLstr, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByTax_PatternCode", gModuleName)
+            Throw LANVOVEXError(ex, "GetListByTax_PatternCode", gModuleName)
         End Try
     End Function
 
@@ -35,7 +35,7 @@ Public Class dSTaxAddOns
             End If
             Return OpenDataTable(SQLstr, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -59,7 +59,7 @@ Public Class dSTaxAddOns
             SQLstr = "SELECT " & dbHelper.GetFieldNames(TableName) & " FROM STaxAddOns WHERE TaxCode=" & pTaxCode & " AND PatternCode=" & pPatternCode & " ORDER BY TaxAddOnItemCode"
             Return OpenDataTable(SQLstr, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 

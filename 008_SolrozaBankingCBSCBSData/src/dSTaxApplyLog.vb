@@ -22,7 +22,7 @@ Public Class dSTaxApplyLog
             ExecuteQuery(sQry, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteRecordsByRefNo_Date", gModuleName, True)
+            Throw LANVOVEXError(ex, "DeleteRecordsByRefNo_Date", gModuleName, True)
         End Try
     End Function
 
@@ -39,7 +39,7 @@ Public Class dSTaxApplyLog
             ExecuteQuery(sQry, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteRecordsByRefNo_Date_TaxCode", gModuleName, True)
+            Throw LANVOVEXError(ex, "DeleteRecordsByRefNo_Date_TaxCode", gModuleName, True)
         End Try
     End Function
 
@@ -61,7 +61,7 @@ Public Class dSTaxApplyLog
             ExecuteQuery(sQry, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkStatusVoucherGenerated", gModuleName, True)
+            Throw LANVOVEXError(ex, "MarkStatusVoucherGenerated", gModuleName, True)
         End Try
     End Function
 
@@ -81,7 +81,7 @@ Public Class dSTaxApplyLog
             ExecuteQuery(sQry, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkDelStatusForDeletedVchInDaily", gModuleName, True)
+            Throw LANVOVEXError(ex, "MarkDelStatusForDeletedVchInDaily", gModuleName, True)
         End Try
     End Function
 
@@ -109,7 +109,7 @@ Public Class dSTaxApplyLog
             sQry &= " group by branchcode,ledgercode,placno"
             Return OpenDataTable(sQry, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRsForDayEndVoucherGeneration", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRsForDayEndVoucherGeneration", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -134,7 +134,7 @@ Public Class dSTaxApplyLog
             sQry &= " order by branchcode,ledgercode,placno"
             Return OpenDataTable(sQry, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRsForDayEndVoucherGenerationNew", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRsForDayEndVoucherGenerationNew", gModuleName, True)
         End Try
     End Function
 
@@ -149,7 +149,7 @@ Public Class dSTaxApplyLog
             sQry &= " order by auto"
             Return OpenDataTable(sQry, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByRefDate_No", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListByRefDate_No", gModuleName, True)
         End Try
     End Function
 
@@ -165,7 +165,7 @@ Public Class dSTaxApplyLog
 
             Return OpenDataTable(sQry, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -181,7 +181,7 @@ Public Class dSTaxApplyLog
             Next
             Return UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -199,7 +199,7 @@ Public Class dSTaxApplyLog
                 Return 0
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextSTaxAuto", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNextSTaxAuto", gModuleName, True)
         End Try
     End Function
 
@@ -244,7 +244,7 @@ Public Class dSTaxApplyLog
             ExecuteQuery(sQry, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkPLAutoInStaxLog", gModuleName, True)
+            Throw LANVOVEXError(ex, "MarkPLAutoInStaxLog", gModuleName, True)
         End Try
 
     End Function
@@ -347,7 +347,7 @@ Public Class dSTaxApplyLog
 
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateDailyTransactionForServiceTaxCharges", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateDailyTransactionForServiceTaxCharges", gModuleName, True)
         End Try
     End Function
 
@@ -365,7 +365,7 @@ Public Class dSTaxApplyLog
             End If
             Return OpenDataTable(sQry, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetScrollidAndTDBatchByRefNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetScrollidAndTDBatchByRefNo", gModuleName, True)
         End Try
     End Function
 
@@ -383,7 +383,7 @@ Public Class dSTaxApplyLog
             ExecuteQuery(sQry, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkDelStatusForPendingCharges", gModuleName, True)
+            Throw LANVOVEXError(ex, "MarkDelStatusForPendingCharges", gModuleName, True)
         End Try
     End Function
 End Class

@@ -37,7 +37,7 @@ Public Class dSafeCustody
             Return OpenDataTable(strQuery, TableName, True)
 
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -53,7 +53,7 @@ Public Class dSafeCustody
             Return UpdateDataTable(rs, True)
 
         Catch Excep As Exception
-            Throw VSTLError(Excep, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(Excep, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -76,7 +76,7 @@ Public Class dSafeCustody
                 Return 1
             End If
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetNextReceiptNo", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetNextReceiptNo", gModuleName, True)
         End Try
     End Function
 
@@ -97,7 +97,7 @@ Public Class dSafeCustody
             With dlBranLimit
                 rsBrLimit = .GetRecord(pBranchCode, Nothing)
                 ' The branch record must exist. With no row, Rows(0) throws, and the error is
-                ' rethrown through VSTLError.
+                ' rethrown through LANVOVEXError.
                 If Not IsDBNull(rsBrLimit.Rows(0).Item("UserDeptWiseAutho")) Then
                     If rsBrLimit.Rows(0).Item("UserDeptWiseAutho") = 1 Then
                         ' An unknown user gives Nothing, which converts to 0. That case, like a
@@ -121,7 +121,7 @@ Public Class dSafeCustody
             End With
 
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetUnAuthorisedList", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetUnAuthorisedList", gModuleName, True)
         Finally
             ' Runs on every path, including the early empty-table return.
             If Not (rsBrLimit Is Nothing) Then
@@ -175,7 +175,7 @@ Public Class dSafeCustody
             End With
 
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetDelUnAuthorisedList", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetDelUnAuthorisedList", gModuleName, True)
         Finally
             If Not (rsBrLimit Is Nothing) Then
                 rsBrLimit.Clear()
@@ -204,7 +204,7 @@ Public Class dSafeCustody
             Return OpenDataTable(strQuery, TableName, True)
 
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetRecordforDelivery", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetRecordforDelivery", gModuleName, True)
         End Try
     End Function
 
@@ -223,7 +223,7 @@ Public Class dSafeCustody
             Return OpenDataTable(STrQuery, TableName, True)
 
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetListForDelivery", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetListForDelivery", gModuleName, True)
         End Try
     End Function
 End Class

@@ -36,7 +36,7 @@ Public Class dSecurityAuctionMst
             Return (OpenDataTable(strSQL, TableName, True))
         Catch excp As Exception
             'Error Handler
-            Throw VSTLError(excp, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -46,7 +46,7 @@ Public Class dSecurityAuctionMst
             Return (UpdateDataTable(rs))
         Catch excp As Exception
             'Error Handler
-            Throw VSTLError(excp, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(excp, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -67,7 +67,7 @@ Public Class dSecurityAuctionMst
             Return (OpenDataTable(SqlStr, TableName))
         Catch excp As Exception
             'Error Handler
-            Throw VSTLError(excp, "GetListForAuctionEntry", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetListForAuctionEntry", gModuleName, True)
         End Try
     End Function
 
@@ -90,7 +90,7 @@ Public Class dSecurityAuctionMst
             Return True
         Catch excp As Exception
             'Error Handler
-            Throw VSTLError(excp, "GenerateAuctionEntry", gModuleName, True)
+            Throw LANVOVEXError(excp, "GenerateAuctionEntry", gModuleName, True)
         End Try
     End Function
 
@@ -107,7 +107,7 @@ Public Class dSecurityAuctionMst
             Return (OpenDataTable(SqlStr, TableName))
         Catch excp As Exception
             'Error Handler
-            Throw VSTLError(excp, "GetListForAuctionEntryAutho", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetListForAuctionEntryAutho", gModuleName, True)
         End Try
     End Function
 
@@ -142,7 +142,7 @@ Public Class dSecurityAuctionMst
             Return True
         Catch excp As Exception
             'Error Handler
-            Throw VSTLError(excp, "PassRejectAuctionEntry", gModuleName, True)
+            Throw LANVOVEXError(excp, "PassRejectAuctionEntry", gModuleName, True)
         End Try
     End Function
 #End Region
@@ -162,7 +162,7 @@ Public Class dSecurityAuctionMst
             Return (OpenDataTable(SqlStr, TableName))
         Catch excp As Exception
             'Error Handler
-            Throw VSTLError(excp, "GetListForAuctionCancel", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetListForAuctionCancel", gModuleName, True)
         End Try
     End Function
 
@@ -177,7 +177,7 @@ Public Class dSecurityAuctionMst
             Return True
         Catch excp As Exception
             'Error Handler
-            Throw VSTLError(excp, "GenerateAuctionEntry", gModuleName, True)
+            Throw LANVOVEXError(excp, "GenerateAuctionEntry", gModuleName, True)
         End Try
     End Function
 
@@ -193,7 +193,7 @@ Public Class dSecurityAuctionMst
             Return (OpenDataTable(SqlStr, TableName))
         Catch excp As Exception
             'Error Handler
-            Throw VSTLError(excp, "GetListForAuctionCancelAutho", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetListForAuctionCancelAutho", gModuleName, True)
         End Try
     End Function
 
@@ -225,7 +225,7 @@ Public Class dSecurityAuctionMst
             Return True
         Catch excp As Exception
             'Error Handler
-            Throw VSTLError(excp, "PassRejectAuctionEntry", gModuleName, True)
+            Throw LANVOVEXError(excp, "PassRejectAuctionEntry", gModuleName, True)
         End Try
     End Function
 #End Region
@@ -248,7 +248,7 @@ Public Class dSecurityAuctionMst
             Return (OpenDataTable(SqlStr, TableName))
         Catch excp As Exception
             'Error Handler
-            Throw VSTLError(excp, "GetListForAuctionCancel", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetListForAuctionCancel", gModuleName, True)
         End Try
     End Function
 
@@ -263,7 +263,7 @@ Public Class dSecurityAuctionMst
             Return (OpenDataTable(sqlStr, TableName))
         Catch excp As Exception
             'Error Handler
-            Throw VSTLError(excp, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetRecord", gModuleName, True)
         End Try
     End Function
 

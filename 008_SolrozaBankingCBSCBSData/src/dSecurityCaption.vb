@@ -31,7 +31,7 @@ Public Class dSecurityCaption
             Return (OpenDataTable(strSQL, TableName))
         Catch excp As Exception
             'Error Handler
-            Throw VSTLError(excp, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetRecord", gModuleName, True)
         End Try
     End Function
 #End Region
@@ -43,7 +43,7 @@ Public Class dSecurityCaption
             Return (UpdateDataTable(rs))
         Catch excp As Exception
             'Error Handler
-            Throw VSTLError(excp, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(excp, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -61,7 +61,7 @@ Public Class dSecurityCaption
             Return (OpenDataTable(SQLstr, TableName))
         Catch excp As Exception
             'Error Handler
-            Throw VSTLError(excp, "GetVariableList", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetVariableList", gModuleName, True)
         End Try
     End Function
 
@@ -73,7 +73,7 @@ Public Class dSecurityCaption
             Return (OpenDataTable(SQLstr, TableName))
         Catch excp As Exception
             'Error Handler
-            Throw VSTLError(excp, "GetCaptionList", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetCaptionList", gModuleName, True)
         End Try
     End Function
 
@@ -95,7 +95,7 @@ Public Class dSecurityCaption
                 Return 0
             End If
         Catch excp As Exception
-            Throw VSTLError(excp, "GetSpecificFieldNumber", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetSpecificFieldNumber", gModuleName, True)
         End Try
     End Function
 
@@ -114,7 +114,7 @@ Public Class dSecurityCaption
             Return (dtbl)
         Catch excp As Exception
             'Error Handler
-            Throw VSTLError(excp, "GetSecurityBaseCode", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetSecurityBaseCode", gModuleName, True)
         End Try
     End Function
 
@@ -136,7 +136,7 @@ Public Class dSecurityCaption
             Return (OpenDataTable(strSQL, TableName))
         Catch excp As Exception
             'Error Handler
-            Throw VSTLError(excp, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetRecord", gModuleName, True)
         End Try
     End Function
 

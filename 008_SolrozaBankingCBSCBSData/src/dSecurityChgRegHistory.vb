@@ -29,7 +29,7 @@ Public Class dSecurityChgRegHistory
             Return (OpenDataTable(strSQL, TableName))
         Catch excp As Exception
             'Error Handler
-            Throw VSTLError(excp, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -56,7 +56,7 @@ Public Class dSecurityChgRegHistory
             Return (UpdateDataTable(rs))
         Catch excp As Exception
             'Error Handler
-            Throw VSTLError(excp, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(excp, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -93,7 +93,7 @@ Public Class dSecurityChgRegHistory
             Return (OpenDataTable(strSQL, TableName))
         Catch excp As Exception
             'Error Handler
-            Throw VSTLError(excp, "GetListForAuthorisation", gModuleName, True)
+            Throw LANVOVEXError(excp, "GetListForAuthorisation", gModuleName, True)
         End Try
     End Function
 

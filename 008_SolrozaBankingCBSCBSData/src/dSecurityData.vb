@@ -27,14 +27,14 @@ Public Class dSecurityData
             End If
             Return (OpenDataTable(sSQL, TableName))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
         Try
             Return (UpdateDataTable(rs))
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     Public Function GetNextSerialNumber(ByVal pAcno As Double, ByVal pLimitNumber As Short) As Integer
@@ -52,7 +52,7 @@ Public Class dSecurityData
                 Return 1
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextSerialNumber", gModuleName)
+            Throw LANVOVEXError(ex, "GetNextSerialNumber", gModuleName)
         End Try
     End Function
     Public Function GetList(ByVal pAcno As Double, ByVal pLimitNumber As Short) As DataTable
@@ -61,7 +61,7 @@ Public Class dSecurityData
             sSQL = "Select BranchCode,Acno,LimitNumber,SerialNumber,FieldNumber From SecurityData Where Acno=" & pAcno & " And LimitNumber=" & pLimitNumber & " Order By SerialNumber,FieldNumber"
             Return (OpenDataTable(sSQL, TableName))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
     Public Function GetList_SerialNo(ByVal pAcno As Double, ByVal pLimitNumber As Short, ByVal pSerialNumber As Short) As DataTable
@@ -70,7 +70,7 @@ Public Class dSecurityData
             sSQL = "Select BranchCode,Acno,LimitNumber,FieldNumber From SecurityData Where Acno=" & pAcno & " And LimitNumber=" & pLimitNumber & " And SerialNumber=" & pSerialNumber & " Order By SerialNumber,FieldNumber"
             Return (OpenDataTable(sSQL, TableName))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList_SerialNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetList_SerialNo", gModuleName)
         End Try
     End Function
     Public Function GetSecurityDataListForDisplay(ByVal pAcno As Double, ByVal pLimitNumber As Short) As DataTable
@@ -82,7 +82,7 @@ Public Class dSecurityData
             sSQL = "Select SD.SerialNumber,SD.ValueN From LimitAccount L,SecurityData SD,SecurityCaption SC Where L.AcNo = SD.AcNo And L.LimitNumber = SD.LimitNumber And SC.SecurityBaseCode=L.SecurityBaseCode And SD.SecurityBaseCode=SC.SecurityBaseCode And SC.FieldNumber=99 And SC.FieldNumber=SD.FieldNumber And L.Acno=" & pAcno & " And L.LimitNumber=" & pLimitNumber & " and SD.status <> 9 "
             Return (OpenDataTable(sSQL, TableName))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSecurityDataListForDisplay", gModuleName)
+            Throw LANVOVEXError(ex, "GetSecurityDataListForDisplay", gModuleName)
         End Try
     End Function
     Public Function GetSecurityDataList(ByVal pAcno As Double, ByVal pLimitNumber As Short) As DataTable
@@ -105,7 +105,7 @@ Public Class dSecurityData
 
             Return (OpenDataTable(sSQL, TableName))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSecurityDataListForDisplay", gModuleName)
+            Throw LANVOVEXError(ex, "GetSecurityDataListForDisplay", gModuleName)
         End Try
     End Function
 
@@ -137,7 +137,7 @@ Public Class dSecurityData
             End If
             Return (OpenDataTable(sSQL, TableName))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSecurityDataList", gModuleName)
+            Throw LANVOVEXError(ex, "GetSecurityDataList", gModuleName)
         End Try
     End Function
 
@@ -150,7 +150,7 @@ Public Class dSecurityData
                        " and sn.basecode = " & PValueGS & " and sd.Acno = " & pAcno & " and (UPPER(sn.langid) = UPPER('en-US'))  "
             Return (OpenDataTable(sSQL, TableName))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSecutiyValue", gModuleName)
+            Throw LANVOVEXError(ex, "GetSecutiyValue", gModuleName)
         End Try
     End Function
     Public Function UpdateSecurityValue(ByVal mNewval As Decimal, ByVal mAcno As Double, ByVal mLimitNo As Integer, ByVal mSecCode As Integer) As Boolean
@@ -181,7 +181,7 @@ Public Class dSecurityData
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSecurityDataList", gModuleName)
+            Throw LANVOVEXError(ex, "GetSecurityDataList", gModuleName)
         End Try
 
     End Function
@@ -203,7 +203,7 @@ Public Class dSecurityData
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "HaveSecurityDataWithoutLimitForAcNo", gModuleName)
+            Throw LANVOVEXError(ex, "HaveSecurityDataWithoutLimitForAcNo", gModuleName)
         End Try
     End Function
     Public Function GetDepositRateforSec(ByVal pAcno As Double) As DataTable
@@ -214,7 +214,7 @@ Public Class dSecurityData
             sSQL = "select " & GetIsNullForSQL & "(max(valuen),0)  as Rate from securitydata where securitybasecode = 6 and acno = " & pAcno & " and fieldnumber = 8  and securitytype = 0 "
             Return OpenDataTable(sSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDepositRateforSec", gModuleName)
+            Throw LANVOVEXError(ex, "GetDepositRateforSec", gModuleName)
         End Try
 
     End Function
@@ -233,7 +233,7 @@ Public Class dSecurityData
             ExecuteQuery(sSQL)
             CloseMarkingForAcClose = True
         Catch ex As Exception
-            Throw VSTLError(ex, "CloseMarkingForAcClose", gModuleName)
+            Throw LANVOVEXError(ex, "CloseMarkingForAcClose", gModuleName)
         End Try
 
     End Function
@@ -249,7 +249,7 @@ Public Class dSecurityData
                         "and " & GetIsNullForSQL() & "(l.status,0) <> 9 and " & GetIsNullForSQL() & "(l.todatint,0)=0 "
             Return (OpenDataTable(sSQL, TableName))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTotalSecurityAmtForSecId", gModuleName)
+            Throw LANVOVEXError(ex, "GetTotalSecurityAmtForSecId", gModuleName)
         End Try
     End Function
 

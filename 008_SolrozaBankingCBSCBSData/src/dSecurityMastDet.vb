@@ -30,14 +30,14 @@ Public Class dSecurityMastDet : Inherits DataCommon
 
             Return OpenDataTable(Sql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
         Try
             Return UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     Public Function GetNextSerialNumber(ByVal pSecurityId As Integer) As Integer
@@ -55,7 +55,7 @@ Public Class dSecurityMastDet : Inherits DataCommon
                 Return 1
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextSerialNumber", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNextSerialNumber", gModuleName, True)
         End Try
     End Function
     Public Function GetList(ByVal pSecurityId As Integer) As DataTable
@@ -69,7 +69,7 @@ Public Class dSecurityMastDet : Inherits DataCommon
                 " Order By SerialNumber,FieldNumber"
             Return OpenDataTable(Sql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
     Public Function GetList_SerialNo(ByVal pSecurityId As Integer, _
@@ -84,7 +84,7 @@ Public Class dSecurityMastDet : Inherits DataCommon
                   " Order By SerialNumber,FieldNumber"
             Return OpenDataTable(Sql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList_SerialNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList_SerialNo", gModuleName, True)
         End Try
     End Function
     Public Function GetSecurityDataListForDisplay(ByVal pSecurityId As Integer, ByVal pCustNo As Integer) As DataTable
@@ -100,7 +100,7 @@ Public Class dSecurityMastDet : Inherits DataCommon
                     " And L.CustomerNumber =" & pCustNo
             Return OpenDataTable(Sql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSecurityDataListForDisplay", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetSecurityDataListForDisplay", gModuleName, True)
         End Try
     End Function
     Public Function GetSecurityDataList(ByVal pSecurityId As Integer) As DataTable
@@ -115,7 +115,7 @@ Public Class dSecurityMastDet : Inherits DataCommon
                          " And SD.SecurityId =" & pSecurityId
             Return OpenDataTable(Sql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSecurityDataListForDisplay", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetSecurityDataListForDisplay", gModuleName, True)
         End Try
     End Function
     Public Function GetSecurityDataList(ByVal pSecurityId As Integer, _
@@ -145,7 +145,7 @@ Public Class dSecurityMastDet : Inherits DataCommon
             End If
             Return OpenDataTable(Sql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSecurityDataList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetSecurityDataList", gModuleName, True)
         End Try
     End Function
     Public Function GetSecutiyValue(ByVal pAcno As Double, ByVal PValueGS As Integer, Optional ByVal isForAutho As Boolean = False) As DataTable
@@ -163,7 +163,7 @@ Public Class dSecurityMastDet : Inherits DataCommon
 
             Return OpenDataTable(Sql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSecurityDataList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetSecurityDataList", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -194,7 +194,7 @@ Public Class dSecurityMastDet : Inherits DataCommon
             Sql = "update securitydetails set stockvalue = " & mNewval & " where acno = " & mAcno & " and limitno = " & mLimitNo
             ExecuteQuery(Sql, True, 180)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSecurityDataList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetSecurityDataList", gModuleName, True)
         End Try
     End Function
 

@@ -25,7 +25,7 @@ Public Class dSecurityMaster : Inherits DataCommon
             End If
             GetRecord = OpenDataTable(sSQLSt, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -36,7 +36,7 @@ Public Class dSecurityMaster : Inherits DataCommon
             InsertUpdateRecord = UpdateDataTable(dt)
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -58,7 +58,7 @@ Public Class dSecurityMaster : Inherits DataCommon
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextSecurityID", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNextSecurityID", gModuleName, True)
         Finally
             rsTemp = Nothing
         End Try
@@ -76,7 +76,7 @@ Public Class dSecurityMaster : Inherits DataCommon
                 " and   " & GetIsNullForSQL() & " (s.authorised,0) = 0 and  " & GetIsNullForSQL() & "(s.status,0) <> 1 "
             GetUnauthorisedRecord = OpenDataTable(sSQLSt, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -93,7 +93,7 @@ Public Class dSecurityMaster : Inherits DataCommon
             End If
             GetRecordBySecurityId = OpenDataTable(sSQLSt, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -140,7 +140,7 @@ Public Class dSecurityMaster : Inherits DataCommon
             UpdateSecurityDataForSecirityMaster = True
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateSecurityDataForSecirityMaster", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateSecurityDataForSecirityMaster", gModuleName, True)
         Finally
             sSQLSt.Length = 0
             sSQLSt = Nothing
@@ -158,7 +158,7 @@ Public Class dSecurityMaster : Inherits DataCommon
             IsSecurityIdReferenceExists = CBool(oCount)
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "IsSecurityIdReferenceExists", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsSecurityIdReferenceExists", gModuleName, True)
         Finally
             oCount = Nothing
         End Try
@@ -182,7 +182,7 @@ Public Class dSecurityMaster : Inherits DataCommon
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckSecurityUsed", gModuleName, True)
+            Throw LANVOVEXError(ex, "CheckSecurityUsed", gModuleName, True)
         End Try
     End Function
 End Class

@@ -19,7 +19,7 @@ Public Class dSecurityNature : Inherits DataCommon
             GetRecord = OpenDataTable(sSQLSt, TableName, True)
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -28,7 +28,7 @@ Public Class dSecurityNature : Inherits DataCommon
             InsertUpdateRecord = UpdateDataTable(rs, True)
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -47,7 +47,7 @@ Public Class dSecurityNature : Inherits DataCommon
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 
@@ -68,7 +68,7 @@ Public Class dSecurityNature : Inherits DataCommon
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckDuplicate", gModuleName, True)
+            Throw LANVOVEXError(ex, "CheckDuplicate", gModuleName, True)
         End Try
     End Function
 End Class

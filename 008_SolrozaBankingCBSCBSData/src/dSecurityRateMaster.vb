@@ -19,7 +19,7 @@ Public Class dSecurityRateMaster : Inherits DataCommon
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -42,7 +42,7 @@ Public Class dSecurityRateMaster : Inherits DataCommon
             InsertUpdateRecord = UpdateDataTable(rs, True)
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 End Class

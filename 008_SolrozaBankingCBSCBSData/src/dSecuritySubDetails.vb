@@ -24,14 +24,14 @@ Public Class dSecuritySubDetails : Inherits DataCommon
 
             Return OpenDataTable(Sql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
         Try
             Return UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     Public Function GetListForDisplay(ByVal pSecurityId As Integer) As DataTable
@@ -43,7 +43,7 @@ Public Class dSecuritySubDetails : Inherits DataCommon
                 " Order By SrNo"
             Return OpenDataTable(Sql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForDisplay", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForDisplay", gModuleName, True)
         End Try
     End Function
 End Class

@@ -22,7 +22,7 @@ Public Class dSecurityTrans : Inherits DataCommon
             End If
             GetRecord = OpenDataTable(sSQLSt, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -37,7 +37,7 @@ Public Class dSecurityTrans : Inherits DataCommon
             dt.Rows(0).Item("Auto") = iTransID
             InsertUpdateRecord = UpdateDataTable(dt)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -53,7 +53,7 @@ Public Class dSecurityTrans : Inherits DataCommon
                 GetIsNullForSQL() & "(s.status,0) <> 9 and Trntype = " & pTrnType
             GetUnauthorisedRecord = OpenDataTable(sSQLSt, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -69,7 +69,7 @@ Public Class dSecurityTrans : Inherits DataCommon
             End If
             GetRecordBySecurityId = OpenDataTable(sSQLSt, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -83,7 +83,7 @@ Public Class dSecurityTrans : Inherits DataCommon
             "where(a.acno = b.acno And a.acno = d.acno And a.status <> 9 And d.securityid = " & pSecurityId & " and d.status <> 9)"
             IsValidForRelease = OpenDataTable(sSQLSt, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 End Class

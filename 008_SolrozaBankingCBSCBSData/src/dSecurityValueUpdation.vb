@@ -17,7 +17,7 @@ Public Class dSecurityValueUpdation : Inherits DataCommon
             GetRecord = OpenDataTable(sQuery, TableName, True)
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     'GetList Function for Retriving all Security
@@ -30,7 +30,7 @@ Public Class dSecurityValueUpdation : Inherits DataCommon
             GetList = OpenDataTable(sSQLSt, TableName, True)
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 
@@ -55,7 +55,7 @@ Public Class dSecurityValueUpdation : Inherits DataCommon
             InsertUpdateRecord = UpdateDataTable(rs, True)
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -72,7 +72,7 @@ Public Class dSecurityValueUpdation : Inherits DataCommon
             rsTemp = OpenDataTable(sSQLSt, "", True)
             GetAutoNo = Val(rsTemp.Rows(0).Item("BatchId"))
         Catch ex As Exception
-            Throw VSTLError(ex, "AutoNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "AutoNo", gModuleName, True)
         End Try
     End Function
 
@@ -88,7 +88,7 @@ Public Class dSecurityValueUpdation : Inherits DataCommon
             GetValuationRecord = OpenDataTable(sQuery, TableName, True)
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetValuationRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetValuationRecord", gModuleName, True)
         End Try
     End Function
 End Class

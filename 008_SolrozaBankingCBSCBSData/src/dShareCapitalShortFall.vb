@@ -26,7 +26,7 @@ Public Class dShareCapitalShortFall
             GetRecord = OpenDataTable(sSQLSt, TableName, True)
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -52,7 +52,7 @@ Public Class dShareCapitalShortFall
             InsertUpdateRecord = UpdateDataTable(rs, True)
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -67,7 +67,7 @@ Public Class dShareCapitalShortFall
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 
@@ -79,7 +79,7 @@ Public Class dShareCapitalShortFall
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByPatternNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListByPatternNo", gModuleName, True)
         End Try
     End Function
 
@@ -94,7 +94,7 @@ Public Class dShareCapitalShortFall
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAmtCond", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByAmtCond", gModuleName, True)
         End Try
     End Function
 End Class

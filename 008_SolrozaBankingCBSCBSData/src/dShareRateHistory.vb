@@ -22,7 +22,7 @@ Public Class dShareRateHistory
             End If
             GetRecord = OpenDataTable(sQueryToExecute, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -41,7 +41,7 @@ Public Class dShareRateHistory
             Next
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -58,7 +58,7 @@ Public Class dShareRateHistory
             End If
             GetRecordByScriptCode_Date = OpenDataTable(sQueryToExecute, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByScriptCode_Date", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByScriptCode_Date", gModuleName, True)
         End Try
     End Function
 
@@ -81,7 +81,7 @@ Public Class dShareRateHistory
 
             GetRateListForEntry = OpenDataTable(strQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRateListForEntry", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRateListForEntry", gModuleName, True)
         End Try
     End Function
 End Class

@@ -21,7 +21,7 @@ Public Class dShareScriptMaster
             End If
             GetRecord = OpenDataTable(sQueryToExecute, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -36,7 +36,7 @@ Public Class dShareScriptMaster
             End If
             GetRecordByScriptCode = OpenDataTable(sQueryToExecute, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByScriptCode", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByScriptCode", gModuleName, True)
         End Try
     End Function
 
@@ -55,7 +55,7 @@ Public Class dShareScriptMaster
             Next
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -75,7 +75,7 @@ Public Class dShareScriptMaster
             'Get the Department Wise ,
             rsBranch = obj.GetRecord(pBranchId)
             ' The branch record must exist. With no rows, Rows(0) throws and the error is rethrown
-            ' through VSTLError.
+            ' through LANVOVEXError.
             If Not IsDBNull(rsBranch.Rows(0).Item("UserDeptWiseAutho")) Then
                 ' Comparing the Object column to 1 compiles only because this file does not turn
                 ' Option Strict on.
@@ -98,7 +98,7 @@ Public Class dShareScriptMaster
             strQuery = "select sm.auto,sm.scriptcode,sm.companyname,sm.lastprice,u.alphacode,u.code,sm.status from ShareScriptMaster sm,users u where u.code=sm.operator and sm.authorised=0 and  " & GetIsNullForSQL() & "(sm.status,0)<>9 " & strUserDeptWise & " order by sm.auto"
             Return OpenDataTable(strQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthorisation", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForAuthorisation", gModuleName, True)
         Finally
             ' Runs on success and on error, so the branch table is always released.
             If Not rsBranch Is Nothing Then
@@ -142,7 +142,7 @@ Public Class dShareScriptMaster
             strQuery = "select sm.auto,sm.scriptcode,sm.companyname,sm.lastprice,u.alphacode,u.code,sm.status from ShareScriptMaster sm,users u where u.code=sm.operator and sm.authorised=0 and  " & GetIsNullForSQL() & "(sm.status,0)<>9 and sm.scriptcode = '" & pScriptCode & "' " & strUserDeptWise & " order by sm.auto"
             Return OpenDataTable(strQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForScriptAuthorisation", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForScriptAuthorisation", gModuleName, True)
         Finally
             If Not rsBranch Is Nothing Then
                 rsBranch.Clear()
@@ -165,7 +165,7 @@ Public Class dShareScriptMaster
 
             GetScriptCodeList = OpenDataTable((strQuery), TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetScriptCodeList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetScriptCodeList", gModuleName, True)
         End Try
     End Function
 
@@ -179,7 +179,7 @@ Public Class dShareScriptMaster
             Return ExecuteQuery(strQuery, True, 180)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "SetLastPriceFromAscii", gModuleName, True)
+            Throw LANVOVEXError(ex, "SetLastPriceFromAscii", gModuleName, True)
         End Try
     End Function
 
@@ -218,7 +218,7 @@ Public Class dShareScriptMaster
             GetListOfscriptbyNameorISIN = OpenDataTable((strQuery), "", True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListOfscriptbyNameorISIN", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListOfscriptbyNameorISIN", gModuleName, True)
         End Try
     End Function
 End Class

@@ -23,7 +23,7 @@ Public Class dSignatories
             End If
             GetRecord = OpenDataTable(sQueryToExecute, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -38,7 +38,7 @@ Public Class dSignatories
             Next
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -57,7 +57,7 @@ Dim strQuery As String = "SELECT auto, branchcode, acno, name, designation, limi
 
             GetList = OpenDataTable((strQuery), TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 
@@ -74,7 +74,7 @@ Dim strQuery As String = "SELECT auto, branchcode, acno, name, designation, limi
             ' True means only that no error was raised, not that any row existed.
             RemoveContents = True
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveContents", gModuleName, True)
+            Throw LANVOVEXError(ex, "RemoveContents", gModuleName, True)
         End Try
     End Function
 
@@ -88,7 +88,7 @@ Dim strQuery As String = "SELECT auto, branchcode, acno, name, designation, limi
 
             DeleteRecord = True
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "DeleteRecord", gModuleName, True)
         End Try
     End Function
 
@@ -107,7 +107,7 @@ Dim strQuery As String = "SELECT auto, branchcode, acno, name, designation, limi
 
             GetValidSignatoriesList = OpenDataTable((strSQL), TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetValidSignatoriesList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetValidSignatoriesList", gModuleName, True)
         End Try
     End Function
 
@@ -129,7 +129,7 @@ Dim strQuery As String = "SELECT auto, branchcode, acno, name, designation, limi
                 GetNextSignatoriesAuto = 0
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextSignatoriesAuto", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNextSignatoriesAuto", gModuleName, True)
         End Try
     End Function
 
@@ -144,7 +144,7 @@ Dim strQuery As String = "SELECT auto, branchcode, acno, name, designation, limi
             GetListOfAllFieldsForAccount = OpenDataTable(strQuery, TableName, True)
         Catch ex As Exception
             ' Errors from this method are reported under the name GetListAllFields.
-            Throw VSTLError(ex, "GetListAllFields", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListAllFields", gModuleName, True)
         End Try
     End Function
 

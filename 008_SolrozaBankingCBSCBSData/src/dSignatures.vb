@@ -51,7 +51,7 @@ Public Class dSignatures
             GetRecordByAcNo = OpenDataTable(strSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
 
         Finally
             blnUseSignServer = False
@@ -169,7 +169,7 @@ Public Class dSignatures
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSignaturewithout", gModuleName)
+            Throw LANVOVEXError(ex, "GetSignaturewithout", gModuleName)
         Finally
             ' On Oracle the scratch table is a real table, so the drop sits in Finally and
             ' also runs after an error. Tablename stays blank only if the failure came before
@@ -304,7 +304,7 @@ Public Class dSignatures
             blndata = True
             Return oRptData.m_Report
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSignaturewithout", gModuleName)
+            Throw LANVOVEXError(ex, "GetSignaturewithout", gModuleName)
         Finally
             rs = Nothing
             If DBType = DataBaseTypeEnum.Oracle Then
@@ -321,7 +321,7 @@ Public Class dSignatures
     ''' <summary>
     ''' Saves the table through UpdateDataTable. Only row 0 is checked: when it is new, it gets
     ''' the next Auto number first, and other added rows get none here. An empty table fails at
-    ''' Rows(0) and surfaces through VSTLError.
+    ''' Rows(0) and surfaces through LANVOVEXError.
     ''' </summary>
     Public Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
         Try
@@ -333,7 +333,7 @@ Public Class dSignatures
             Return UpdateDataTable(rs, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 
         Finally
             blnUseSignServer = False
@@ -352,7 +352,7 @@ Public Class dSignatures
 
             GetList = OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             blnUseSignServer = False
         End Try
@@ -376,7 +376,7 @@ Public Class dSignatures
             GetRecordByCustID = OpenDataTable(strSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByCustID", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByCustID", gModuleName)
         Finally
             blnUseSignServer = False
         End Try
@@ -400,7 +400,7 @@ Public Class dSignatures
             GetRecordByUserID = OpenDataTable(strSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByUserID", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByUserID", gModuleName)
         Finally
             blnUseSignServer = False
         End Try
@@ -418,7 +418,7 @@ Public Class dSignatures
 
             GetRecordByAuto = OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByAuto", gModuleName)
         Finally
             blnUseSignServer = False
         End Try
@@ -532,7 +532,7 @@ Public Class dSignatures
             GetAuthorisedList = OpenDataTable(strSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAuthorisedList", gModuleName)
+            Throw LANVOVEXError(ex, "GetAuthorisedList", gModuleName)
         Finally
             blnUseSignServer = False
         End Try
@@ -611,7 +611,7 @@ Public Class dSignatures
             End If
             GetShaheenRep = OpenDataTable(strSQL, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetShaheenRep", gModuleName)
+            Throw LANVOVEXError(ex, "GetShaheenRep", gModuleName)
         End Try
     End Function
 
@@ -634,7 +634,7 @@ Public Class dSignatures
             bReturn = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateStatus", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateStatus", gModuleName)
 
         Finally
             blnUseSignServer = False
@@ -662,7 +662,7 @@ Public Class dSignatures
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsSignatoriesPhotoSignUnAuthorised", gModuleName)
+            Throw LANVOVEXError(ex, "IsSignatoriesPhotoSignUnAuthorised", gModuleName)
 
         Finally
             blnUseSignServer = False
@@ -683,7 +683,7 @@ Public Class dSignatures
             GetRecordByEmpCode = OpenDataTable(strSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByEmpCode", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByEmpCode", gModuleName)
         Finally
             blnUseSignServer = False
         End Try
@@ -708,7 +708,7 @@ Public Class dSignatures
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsSignatoriesPhotoSignUnAuthorised", gModuleName)
+            Throw LANVOVEXError(ex, "IsSignatoriesPhotoSignUnAuthorised", gModuleName)
         Finally
             blnUseSignServer = False
         End Try
@@ -735,7 +735,7 @@ Public Class dSignatures
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "EmpSignatureExistsForAcNo", gModuleName)
+            Throw LANVOVEXError(ex, "EmpSignatureExistsForAcNo", gModuleName)
         Finally
             blnUseSignServer = False
         End Try
@@ -764,7 +764,7 @@ Public Class dSignatures
             rsSign = OpenDataTable(strSQL, "EmpPhotoSign", True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFirstEmpPhotoSignForAcNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetFirstEmpPhotoSignForAcNo", gModuleName)
         Finally
             blnUseSignServer = False
         End Try
@@ -793,7 +793,7 @@ Public Class dSignatures
             If myRs.Rows.Count > 0 Then
                 intCustNo = myRs.Rows(0)("Code")
                 ' The Byte targets accept 0 to 255. A larger stored value throws
-                ' OverflowException, which surfaces through VSTLError.
+                ' OverflowException, which surfaces through LANVOVEXError.
                 bytBasetype = myRs.Rows(0)("BaseType")
                 bytMinor = myRs.Rows(0)("Minor")
                 bytSignAtAc = myRs.Rows(0)("SignAtAccount")
@@ -802,7 +802,7 @@ Public Class dSignatures
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcDtl", gModuleName)
+            Throw LANVOVEXError(ex, "GetAcDtl", gModuleName)
         End Try
 
     End Function

@@ -22,7 +22,7 @@ Public Class dSocietyResolution
             sSQL = String.Format(sSQL, TableName, sCode)
             dt = OpenDataTable(sSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
         Return dt
     End Function
@@ -38,7 +38,7 @@ Public Class dSocietyResolution
 
             ret = UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
         Return ret
     End Function
@@ -51,7 +51,7 @@ Public Class dSocietyResolution
             Me.ExecuteQuery(strCmd, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "DeleteRecord", gModuleName, True)
         End Try
     End Function
 
@@ -66,7 +66,7 @@ Public Class dSocietyResolution
                     " where s.operator = U.code and " & GetIsNullForSQL() & "(s.status,0) <> 9 order by s.resolutiondate "
             dt = OpenDataTable(sSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListDescr", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListDescr", gModuleName, True)
         End Try
         Return dt
     End Function
@@ -80,7 +80,7 @@ Public Class dSocietyResolution
                                 " where status=0 order by entrydate ", True), Decimal)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRegulatoryCapital", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRegulatoryCapital", gModuleName, True)
         End Try
 
     End Function
@@ -101,7 +101,7 @@ Public Class dSocietyResolution
             Return (ExecuteQuery(SQLCmd, True, 180) <> 0)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertRecordInRegulatoryCapital", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertRecordInRegulatoryCapital", gModuleName, True)
         End Try
 
     End Function

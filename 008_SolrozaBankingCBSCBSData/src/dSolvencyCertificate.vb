@@ -25,7 +25,7 @@ Public Class dSolvencyCertificate
             Return OpenDataTable(sSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -45,7 +45,7 @@ Public Class dSolvencyCertificate
             Return UpdateDataTable(rs, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -57,7 +57,7 @@ Public Class dSolvencyCertificate
             dt = OpenDataTable(sSQL, TableName, True)
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         Finally
             ' The return value is already taken, so the caller still receives the table.
             dt = Nothing
@@ -79,7 +79,7 @@ Public Class dSolvencyCertificate
 
             dt = dbBRHO.GetRecord(pBranchCode, Nothing)
             ' If the branch code is unknown there is no row, so Rows(0) throws and the error
-            ' passes through VSTLError.
+            ' passes through LANVOVEXError.
             If Not IsDBNull(dt.Rows(0).Item("UserDeptWiseAutho")) Then
                 If dt.Rows(0).Item("UserDeptWiseAutho") = 1 Then
                     dept = ExecuteScalar("select " & GetIsNullForSQL() & "(userdeptcode,0) from users where code=" & pSpr, True)
@@ -103,7 +103,7 @@ Public Class dSolvencyCertificate
                     cond
             Return OpenDataTable(sSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedList", gModuleName, True)
         Finally
             ' Here dt holds the branch record, not the returned list, so disposing it leaves the
             ' result untouched.

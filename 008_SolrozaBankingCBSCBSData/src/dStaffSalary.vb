@@ -38,7 +38,7 @@ Public Class dStaffSalary
             GetRecord = OpenDataTable(strSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -52,7 +52,7 @@ Public Class dStaffSalary
             End If
             Return OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAuto", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByAuto", gModuleName, True)
         End Try
     End Function
 
@@ -66,7 +66,7 @@ Public Class dStaffSalary
             End If
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -82,7 +82,7 @@ Public Class dStaffSalary
                 Return ""
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNewAcNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNewAcNo", gModuleName, True)
         Finally
             ds = Nothing
         End Try
@@ -99,7 +99,7 @@ Public Class dStaffSalary
             If ds.Rows.Count > 0 Then Return True
             Return False
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckFileStatus", gModuleName, True)
+            Throw LANVOVEXError(ex, "CheckFileStatus", gModuleName, True)
         Finally
             If ds IsNot Nothing Then
                 ds.Clear()
@@ -135,7 +135,7 @@ Public Class dStaffSalary
 
             Return OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRSUnAutho", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRSUnAutho", gModuleName, True)
         End Try
     End Function
 
@@ -164,7 +164,7 @@ Public Class dStaffSalary
             ExecuteQuery(strSQL, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateUnAutho", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateUnAutho", gModuleName, True)
         End Try
     End Function
 
@@ -194,7 +194,7 @@ Public Class dStaffSalary
             ExecuteQuery(strSQL, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "RejectRecords", gModuleName, True)
+            Throw LANVOVEXError(ex, "RejectRecords", gModuleName, True)
         End Try
     End Function
 
@@ -210,7 +210,7 @@ Public Class dStaffSalary
             End If
             Return OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthoFileNames", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUnAuthoFileNames", gModuleName, True)
         End Try
     End Function
 
@@ -226,7 +226,7 @@ Public Class dStaffSalary
             dtBranch = OpenDataTable(strSQL.ToString, TableName, True)
             Return dtBranch
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthoBranchList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUnAuthoBranchList", gModuleName, True)
         Finally
             strSQL.Length = 0
             strSQL = Nothing
@@ -253,7 +253,7 @@ Public Class dStaffSalary
 
             Return OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRSUnAuthoByFileName", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRSUnAuthoByFileName", gModuleName, True)
         End Try
     End Function
 
@@ -278,7 +278,7 @@ Public Class dStaffSalary
             ExecuteQuery(strSQL, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateUnAuthoByFileName", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateUnAuthoByFileName", gModuleName, True)
         End Try
     End Function
 
@@ -303,7 +303,7 @@ Public Class dStaffSalary
             ExecuteQuery(strSQL, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "RejectRecordsByFileName", gModuleName, True)
+            Throw LANVOVEXError(ex, "RejectRecordsByFileName", gModuleName, True)
         End Try
     End Function
 
@@ -359,7 +359,7 @@ Public Class dStaffSalary
             dt = OpenDataTable("Select * from " & tmpTableName, "", True)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetInvalidAccounts", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetInvalidAccounts", gModuleName, True)
         Finally
             If DBType = DataBaseTypeEnum.Oracle Then DropTableExist(tmpTableName, True)
             cnClose()
@@ -407,7 +407,7 @@ Public Class dStaffSalary
             ExecuteQuery(strSQL, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "SaveBulkSalaryData", gModuleName, True)
+            Throw LANVOVEXError(ex, "SaveBulkSalaryData", gModuleName, True)
         Finally
             If DBType = DataBaseTypeEnum.Oracle Then DropTableExist(tmpTableName, True)
             cnClose()
@@ -464,7 +464,7 @@ Public Class dStaffSalary
             Return dt
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetInvalidAccountsForAutho", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetInvalidAccountsForAutho", gModuleName, True)
         Finally
             If DBType = DataBaseTypeEnum.Oracle Then DropTableExist(tmpTableName, True)
         End Try
@@ -489,7 +489,7 @@ Public Class dStaffSalary
             Return OpenDataTable(strSQL, "", True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAccountDetails", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAccountDetails", gModuleName, True)
         End Try
     End Function
 
@@ -501,7 +501,7 @@ Public Class dStaffSalary
             ExecuteQuery(strSQL, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkAuthorise", gModuleName, True)
+            Throw LANVOVEXError(ex, "MarkAuthorise", gModuleName, True)
         End Try
     End Function
 
@@ -524,7 +524,7 @@ Public Class dStaffSalary
 
             Return OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAccountGroups", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAccountGroups", gModuleName, True)
         End Try
     End Function
 
@@ -578,7 +578,7 @@ Public Class dStaffSalary
             Return dt
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetInvalidAccountsForAuthoNew", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetInvalidAccountsForAuthoNew", gModuleName, True)
         Finally
             If DBType = DataBaseTypeEnum.Oracle Then DropTableExist(tmpTableName, True)
         End Try
@@ -613,7 +613,7 @@ Public Class dStaffSalary
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateReturnAmount", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateReturnAmount", gModuleName, True)
         Finally
         End Try
     End Function
@@ -636,7 +636,7 @@ Public Class dStaffSalary
             dtGetTrfReturnMemo = OpenDataTable(strGetNPAStatus.ToString, "", True)
             Return dtGetTrfReturnMemo
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTrfReturnMemo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetTrfReturnMemo", gModuleName, True)
         Finally
             strGetNPAStatus = Nothing
         End Try
@@ -655,7 +655,7 @@ Public Class dStaffSalary
                     "and b.branchGrade=t2.BranchGrade and u.Code=" & intSprId
             Return OpenDataTable(strSQL, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "IsStaffsalaryApproved", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsStaffsalaryApproved", gModuleName, True)
         End Try
     End Function
 

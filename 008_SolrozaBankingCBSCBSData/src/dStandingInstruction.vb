@@ -23,7 +23,7 @@ Public Class dStandingInstruction
             End If
             GetRecord = OpenDataTable(gsSql, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -63,7 +63,7 @@ Public Class dStandingInstruction
             gssql = gssql & " order by branchcode,sipriority,code"
             GetSiExecuteRecords = OpenDataTable(gssql, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSiExecuteRecords", gModuleName)
+            Throw LANVOVEXError(ex, "GetSiExecuteRecords", gModuleName)
         End Try
     End Function
 
@@ -83,7 +83,7 @@ Public Class dStandingInstruction
             Next
             InsertUpdateRecord = UpdateDataTable(rs)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -125,7 +125,7 @@ Public Class dStandingInstruction
             lsSql = strSql1
             GetList = OpenDataTable(lsSql, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 
@@ -137,7 +137,7 @@ Public Class dStandingInstruction
             strSql = "select code,sidate,expirydate,amount from StandingInstruction where authorised=0 and indicator<>9 and branchcode=" & lgBranchId & " order by code"
             GetListForCorrDeletion = OpenDataTable(strSql, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForCorrDeletion", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForCorrDeletion", gModuleName)
         End Try
     End Function
 
@@ -167,7 +167,7 @@ Public Class dStandingInstruction
                 GetUnAuthorisedListForDayEnd = 0
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedListForDayEnd", gModuleName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedListForDayEnd", gModuleName)
         Finally
             rsTemp = Nothing
         End Try
@@ -181,7 +181,7 @@ Public Class dStandingInstruction
             strSql = "SELECT " & dbHelper.GetFieldNames(TableName) & "  FROM  StandingInstruction WHERE   (NextMaturityDate = '" & GetDateStringForSQL(NextMaturityDate) & "') AND (DebitAcno = " & DebitAcno & ") and FixedVariable=1 and ExpiryDate >'" & GetDateStringForSQL(mWorkDate) & "' and Authorised is not null And Authorised=0"
             GetPriorityList = OpenDataTable(strSql, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPriorityList", gModuleName)
+            Throw LANVOVEXError(ex, "GetPriorityList", gModuleName)
         End Try
     End Function
 
@@ -193,7 +193,7 @@ Public Class dStandingInstruction
             sql = "SELECT " & dbHelper.GetFieldNames(TableName) & " FROM StandingInstruction WHERE NextMaturityDate='" & GetDateStringForSQL(NextMaturityDate) & "' And " & GetIsNullForSQL() & "(authorised,0)=3 And DebitAcno = " & DebitAcno & " AND FixedVariable=1 and ExpiryDate >'" & GetDateStringForSQL(mWorkDate) & "'"
             GetUnAuthoPriorityList = OpenDataTable(sql, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPriorityList", gModuleName)
+            Throw LANVOVEXError(ex, "GetPriorityList", gModuleName)
         End Try
     End Function
 
@@ -205,7 +205,7 @@ Public Class dStandingInstruction
             strSql = "SELECT DISTINCT NextMaturityDate FROM StandingInstruction WHERE  DebitAcno = " & DebitAcno & " and FixedVariable=1 and ExpiryDate >'" & GetDateStringForSQL(mWorkDate) & "'"
             GetDateList = OpenDataTable(strSql, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDateList", gModuleName)
+            Throw LANVOVEXError(ex, "GetDateList", gModuleName)
         End Try
     End Function
 
@@ -232,7 +232,7 @@ Public Class dStandingInstruction
             gsSql = "select s.code,s.sidate,s.amount,u.alphacode as opr,s.operator,s.indicator,s.DebitAcno,s.CreditAcno,s.NextMaturityDate from standinginstruction s,users u where s.operator=u.code and s.authorised=3 and s.branchcode=" & BranchID & strCriteria & " order by s.code"
             GetAuthoList = OpenDataTable(gsSql, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAuthoList", gModuleName)
+            Throw LANVOVEXError(ex, "GetAuthoList", gModuleName)
         End Try
     End Function
 
@@ -241,7 +241,7 @@ Public Class dStandingInstruction
         Try
             GetNextAuto = GetNextCodeNo(TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextCode", gModuleName)
+            Throw LANVOVEXError(ex, "GetNextCode", gModuleName)
         End Try
     End Function
 
@@ -261,7 +261,7 @@ Public Class dStandingInstruction
                 GetNextPriority = 0
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextPriority", gModuleName)
+            Throw LANVOVEXError(ex, "GetNextPriority", gModuleName)
         End Try
     End Function
 
@@ -297,7 +297,7 @@ Public Class dStandingInstruction
             gssql = gssql & " order by s.branchcode,s.sipriority,s.code"
             GetSiExecuteRecordsARS = OpenDataTable(gssql, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSiExecuteRecordsARS", gModuleName)
+            Throw LANVOVEXError(ex, "GetSiExecuteRecordsARS", gModuleName)
         End Try
     End Function
 
@@ -312,7 +312,7 @@ Public Class dStandingInstruction
                 " and expirydate > '" & GetDateStringForSQL(workingdate) & "'"
             GetPaymentScheduleDetails = OpenDataTable(sql, "")
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPaymentScheduleDetails", gModuleName)
+            Throw LANVOVEXError(ex, "GetPaymentScheduleDetails", gModuleName)
         End Try
     End Function
 
@@ -339,7 +339,7 @@ Public Class dStandingInstruction
             ' This is True when at least one row changed, so an unknown code returns False.
             Return ExecuteQuery(strSql) <> 0
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdatePaymentScheduleDate", gModuleName)
+            Throw LANVOVEXError(ex, "UpdatePaymentScheduleDate", gModuleName)
         End Try
     End Function
 
@@ -354,7 +354,7 @@ Public Class dStandingInstruction
             strSql = strSql & " where code=" & code
             Return ExecuteQuery(strSql) <> 0
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateSIExecutionDate", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateSIExecutionDate", gModuleName)
         End Try
     End Function
 
@@ -373,7 +373,7 @@ Public Class dStandingInstruction
                 IsSIExists = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsSIExists", gModuleName)
+            Throw LANVOVEXError(ex, "IsSIExists", gModuleName)
         Finally
             objResult = Nothing
         End Try

@@ -32,14 +32,14 @@ Public Class dStatementByEmail
             End If
             GetRecord = OpenDataTable(lQuery, tablename, True)
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(Ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
         Try
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw (VSTLError(ex, "InsertUpdateRecord", gModuleName, True))
+            Throw (LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True))
         End Try
     End Function
     ''' <summary>
@@ -66,7 +66,7 @@ Public Class dStatementByEmail
             End If
             GetList = OpenDataTable(lQuery, tablename, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -81,7 +81,7 @@ Public Class dStatementByEmail
             ExecuteQuery(lQuery, True, 180)
             DeleteRecord = True
         Catch Ex As Exception
-            Throw VSTLError(Ex, "DeleteRecord", gModuleName, True)
+            Throw LANVOVEXError(Ex, "DeleteRecord", gModuleName, True)
         End Try
     End Function
     Function GetAcListForMappingByCustId(ByVal pCustNo As Long, ByVal pBranchCode As Integer) As DataTable
@@ -100,7 +100,7 @@ Public Class dStatementByEmail
             lStr = lStr & " order by A.AcNo"
             GetAcListForMappingByCustId = OpenDataTable(lStr, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByCustId", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListByCustId", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -121,7 +121,7 @@ Public Class dStatementByEmail
             End If
             UpdateCustomerEmail = True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateCustomerEmail", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateCustomerEmail", gModuleName, True)
         End Try
     End Function
     Function AddToStatementByEmailHistory(ByVal pAcno As Long, ByVal pStatementDate As Object, _
@@ -165,7 +165,7 @@ Public Class dStatementByEmail
 
             AddToStatementByEmailHistory = UpdateDataTable(rs, lQuery, False)
         Catch ex As Exception
-            Throw VSTLError(ex, "AddToStatementByEmailHistory", gModuleName, True)
+            Throw LANVOVEXError(ex, "AddToStatementByEmailHistory", gModuleName, True)
         End Try
     End Function
     Function GetSMTPDetails() As DataTable
@@ -176,7 +176,7 @@ Public Class dStatementByEmail
                 "From SMTPDetails Where " & GetIsNullForSQL() & "(Status,0) <> 9 order by auto desc"
             GetSMTPDetails = OpenDataTable(lQuery, "SMTPDetails", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSMTPDetails", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetSMTPDetails", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -297,7 +297,7 @@ Public Class dStatementByEmail
             rsr("Status") = 0
             SetSMTPDetails = UpdateDataTable(rs, lQuery, False)
         Catch ex As Exception
-            Throw VSTLError(ex, "SetSMTPDetails", gModuleName, True)
+            Throw LANVOVEXError(ex, "SetSMTPDetails", gModuleName, True)
         Finally
             ofunc = Nothing
         End Try
@@ -391,7 +391,7 @@ Public Class dStatementByEmail
 
             PassRejectSMTPDetails = UpdateDataTable(rs, lQuery, False)
         Catch ex As Exception
-            Throw VSTLError(ex, "PassRejectSMTPDetails", gModuleName, True)
+            Throw LANVOVEXError(ex, "PassRejectSMTPDetails", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -414,7 +414,7 @@ Public Class dStatementByEmail
                 Return ldate
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLastEmailSentDate", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetLastEmailSentDate", gModuleName, True)
         End Try
     End Function
     Function GetListToSendCircular(ByVal pBranchCode As Integer, ByVal pFromAcType As Integer, ByVal pToAcType As Integer, ByVal pBaseType As Int16) As DataTable
@@ -433,7 +433,7 @@ Public Class dStatementByEmail
                                 lStr & " order by a.acno"
             GetListToSendCircular = OpenDataTable(lQuery, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToSendCircular", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListToSendCircular", gModuleName, True)
         End Try
     End Function
     Function GetURLSMSParameters() As DataTable
@@ -444,7 +444,7 @@ Public Class dStatementByEmail
                         " from URLSMSParameters Where Auto=1"
             GetURLSMSParameters = OpenDataTable(lQuery, "URLSMSParameters", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetURLSMSParameters", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetURLSMSParameters", gModuleName, True)
         End Try
     End Function
     Function SetURLSMSParameters(ByRef dt As DataTable) As Boolean
@@ -456,7 +456,7 @@ Public Class dStatementByEmail
                         " from URLSMSParameters Where Auto=1"
             SetURLSMSParameters = UpdateDataTable(dt, lQuery, False)
         Catch ex As Exception
-            Throw VSTLError(ex, "SetURLSMSParameters", gModuleName, True)
+            Throw LANVOVEXError(ex, "SetURLSMSParameters", gModuleName, True)
         End Try
     End Function
 
@@ -509,10 +509,10 @@ Public Class dStatementByEmail
                 End If
                 Return True
             Catch ex As Exception
-                Throw VSTLError(ex, "CreateHistoryForCorrection", gModuleName, True)
+                Throw LANVOVEXError(ex, "CreateHistoryForCorrection", gModuleName, True)
             End Try
         Catch ex As Exception
-            Throw VSTLError(ex, "CreateHistoryForCorrection", gModuleName, True)
+            Throw LANVOVEXError(ex, "CreateHistoryForCorrection", gModuleName, True)
         End Try
     End Function
 
@@ -543,10 +543,10 @@ Public Class dStatementByEmail
                     ExecuteQuery(lQuery, True, 180)
                 End If
             Catch ex As Exception
-                Throw VSTLError(ex, "UpdateHistoryForRejection", gModuleName, True)
+                Throw LANVOVEXError(ex, "UpdateHistoryForRejection", gModuleName, True)
             End Try
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateHistoryForRejection", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateHistoryForRejection", gModuleName, True)
         End Try
     End Function
     Public Function GetRecordHistoryStatementByEmail(ByVal pStmtRefAuto As Integer) As DataTable
@@ -556,7 +556,7 @@ Public Class dStatementByEmail
             rs = OpenDataTable(lQuery, "", True)
             GetRecordHistoryStatementByEmail = rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordHistoryStatementByEmail", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordHistoryStatementByEmail", gModuleName, True)
 
         End Try
     End Function

@@ -31,7 +31,7 @@ Public Class dStatementPrintLog
             End If
             GetRecord = OpenDataTable(strSQL, TableName, True)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(exp, "GetRecord", gModuleName, True)
         End Try
 
     End Function
@@ -43,7 +43,7 @@ Public Class dStatementPrintLog
             strSQL = "Select " & dbHelper.GetFieldNames(TableName) & " from StatementPrintLog where Auto = " & pAuto
             GetRecordByAuto = OpenDataTable(strSQL, TableName, True)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecordByAuto", gModuleName, True)
+            Throw LANVOVEXError(exp, "GetRecordByAuto", gModuleName, True)
         End Try
     End Function
 
@@ -99,7 +99,7 @@ Public Class dStatementPrintLog
             ' Oracle.
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch exp As Exception
-            VSTLError(exp, "InsertUpdateRecord", gModuleName, True)
+            LANVOVEXError(exp, "InsertUpdateRecord", gModuleName, True)
 
         End Try
     End Function
@@ -134,7 +134,7 @@ Public Class dStatementPrintLog
 
             GetList = OpenDataTable(strSQL, TableName, True)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetList", gModuleName, True)
+            Throw LANVOVEXError(exp, "GetList", gModuleName, True)
         End Try
     End Function
 
@@ -162,7 +162,7 @@ Public Class dStatementPrintLog
             AddInStatementPrintDtl = True
 
         Catch exp As Exception
-            Throw VSTLError(exp, "AddInStatementPrintDtl", gModuleName, True)
+            Throw LANVOVEXError(exp, "AddInStatementPrintDtl", gModuleName, True)
         End Try
     End Function
 End Class

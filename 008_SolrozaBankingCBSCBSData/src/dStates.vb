@@ -23,7 +23,7 @@ Public Class dStates
             GetRecord = OpenDataTable(strSQL, TableName, True)
 
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(exp, "GetRecord", gModuleName, True)
 
         End Try
     End Function
@@ -51,7 +51,7 @@ Public Class dStates
 
         Catch exp As Exception
 
-            Throw VSTLError(exp, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(exp, "InsertUpdateRecord", gModuleName, True)
 
         End Try
     End Function
@@ -81,7 +81,7 @@ Public Class dStates
             End If
             Return rs
         Catch exp As Exception
-            Throw VSTLError(exp, "GetList", gModuleName, True)
+            Throw LANVOVEXError(exp, "GetList", gModuleName, True)
 
         End Try
     End Function
@@ -98,7 +98,7 @@ Public Class dStates
             Return retDs
         Catch exp As Exception
 
-            Throw VSTLError(exp, "GetListWithCountryNames", gModuleName, True)
+            Throw LANVOVEXError(exp, "GetListWithCountryNames", gModuleName, True)
 
         End Try
     End Function

@@ -39,7 +39,7 @@ Public Class dStatistics : Inherits DataCommon
             TblName = TableName(StatCode)
             GetRecord = OpenDataTable(sQry, TblName, True)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -118,7 +118,7 @@ Public Class dStatistics : Inherits DataCommon
 savedata:
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     Public Function GetList(ByRef pListOption As EnumClass.myListOptions, ByRef StatCode As EnumClass.spStatictics, Optional ByVal criteria As String = "") As DataTable
@@ -396,7 +396,7 @@ savedata:
                 GetList = OpenDataTable(sQry, "", True)
             End If
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetList", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
     Default Public ReadOnly Property TableName(ByVal StatCode As EnumClass.spStatictics) As String
@@ -699,7 +699,7 @@ savedata:
             strsql = strsql & " Order By Caste.Code"
             Return OpenDataTable(strsql, "", True)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetCasteReligionList", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetCasteReligionList", gModuleName, True)
         Finally
             rTable = Nothing
         End Try
@@ -743,7 +743,7 @@ savedata:
             rTable = OpenDataTable(strSql, tblName, True)
             GetAutoNo = CInt(Val(rTable.Rows(0).Item("code")))
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetAutoNo", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetAutoNo", gModuleName, True)
         Finally
             rTable = Nothing
         End Try
@@ -762,7 +762,7 @@ savedata:
             End If
             rsTable = OpenDataTable(sQry, "", True)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetFdRatePattern", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetFdRatePattern", gModuleName, True)
         End Try
         Return (rsTable)
     End Function
@@ -869,7 +869,7 @@ savedata:
             DropTableExist(tblName, True)
             Return rsTable
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetFdRatePatternFreqWise", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetFdRatePatternFreqWise", gModuleName, True)
         End Try
     End Function
     Public Function GetNewName(ByVal StatCode As EnumClass.spStatictics, ByVal code As Integer) As DataTable
@@ -897,7 +897,7 @@ savedata:
             End If
             GetNewName = OpenDataTable(sQuery, "", True)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetNewName", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetNewName", gModuleName, True)
         End Try
 
     End Function
@@ -933,7 +933,7 @@ savedata:
             TblName = TableName(StatCode)
             GetRecordLang = OpenDataTable(sQry, TblName, True)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetRecordLang", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetRecordLang", gModuleName, True)
         End Try
     End Function
     Public Function GetRecordEnUS(ByVal StatCode As EnumClass.spStatictics, ByVal Code As Short) As DataTable
@@ -962,7 +962,7 @@ savedata:
             End Select
             GetRecordEnUS = OpenDataTable(sQry, "", True)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetRecordEnUS", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetRecordEnUS", gModuleName, True)
         End Try
     End Function
     Public Function GetRecordNotEnUS(ByVal StatCode As EnumClass.spStatictics, ByVal Code As Short) As DataTable
@@ -988,7 +988,7 @@ savedata:
             End Select
             GetRecordNotEnUS = OpenDataTable(sQry, "", True)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetRecordNotEnUS", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetRecordNotEnUS", gModuleName, True)
         End Try
     End Function
     Public Function GetRecordLangid(ByVal StatCode As EnumClass.spStatictics, ByVal Code As Short, ByRef PDescr As String, ByRef pLangid As String) As DataTable
@@ -1003,7 +1003,7 @@ savedata:
             End If
             GetRecordLangid = OpenDataTable(sqry, "", True)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetRecordLangid", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetRecordLangid", gModuleName, True)
         End Try
     End Function
     Public Function GetSubPurposeList(ByVal PurposeCode As Short, ByVal OrderBy As Short) As DataTable
@@ -1025,7 +1025,7 @@ savedata:
             End If
             GetSubPurposeList = OpenDataTable(sQry, "", True)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetSubPurposeList", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetSubPurposeList", gModuleName, True)
         End Try
     End Function
     Public Function GetSubSectorList(ByVal SectorCode As Short, ByVal OrderBy As Short) As DataTable
@@ -1048,7 +1048,7 @@ savedata:
             End If
             GetSubSectorList = OpenDataTable(sQry, "", True)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetSubSectorList", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetSubSectorList", gModuleName, True)
         End Try
     End Function
     Public Function GetSubClientList(ByVal ClientID As Integer, ByVal OrderBy As Short) As DataTable
@@ -1068,7 +1068,7 @@ savedata:
             End If
             GetSubClientList = OpenDataTable(sQry, "", True)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetSubClientList", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetSubClientList", gModuleName, True)
         End Try
     End Function
     Public Function GetSectorByMrtp(ByVal Mrtp As Integer, ByVal OrderBy As Short) As DataTable
@@ -1098,7 +1098,7 @@ savedata:
             End If
             GetSectorByMrtp = OpenDataTable(sQry, "", True)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetSectorByMrtp", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetSectorByMrtp", gModuleName, True)
         End Try
     End Function
     Public Function GetReferedByList(ByVal code As Short) As DataTable
@@ -1119,7 +1119,7 @@ savedata:
             strSqlStr = strSqlStr & " ORDER BY a.Code "
             GetReferedByList = OpenDataTable(strSqlStr, "", True)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetReferedByList", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetReferedByList", gModuleName, True)
         End Try
     End Function
     Public Function GetInComeTax(ByVal memberType As Short, Optional ByVal pFormType As String = "") As DataTable
@@ -1145,7 +1145,7 @@ savedata:
             strSqlStr = strSqlStr & " ORDER BY a.Code "
             GetInComeTax = OpenDataTable(strSqlStr, "", True)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetInComeTax", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetInComeTax", gModuleName, True)
         End Try
     End Function
     Public Function GetSecurityNature(ByVal pBaseCode As Short) As Short
@@ -1159,7 +1159,7 @@ savedata:
                 GetSecurityNature = CShort(lobjAccess_data)
             End If
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetSecurityNature", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "GetSecurityNature", gModuleName, True)
         Finally
             lobjAccess_data = Nothing
         End Try
@@ -1181,7 +1181,7 @@ savedata:
             End If
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "getRiskLevelandPoints", gModuleName, True)
+            Throw basGen.LANVOVEXError(ex, "getRiskLevelandPoints", gModuleName, True)
         End Try
 
     End Function

@@ -26,7 +26,7 @@ Public Class dStockTransaction
             GetRecord = OpenDataTable(myQuery, TableName)
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetRecord", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
 
     End Function
@@ -48,7 +48,7 @@ Public Class dStockTransaction
             InsertUpdateRecord = UpdateDataTable(rs)
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
 
     End Function
@@ -92,7 +92,7 @@ Public Class dStockTransaction
 
             GetListForStockTrn = OpenDataTable(myQuery, TableName)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetListForStockTrn", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetListForStockTrn", gModuleName)
         End Try
 
     End Function
@@ -111,7 +111,7 @@ Public Class dStockTransaction
 
             GetListForLimitStockTrans = OpenDataTable(myQuery)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetListForLimitStockTrans", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetListForLimitStockTrans", gModuleName)
         End Try
 
     End Function
@@ -132,7 +132,7 @@ Public Class dStockTransaction
 
             GetListForLimitStockTrnUpload = OpenDataTable(myQuery)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetListForLimitStockTrnUpload", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetListForLimitStockTrnUpload", gModuleName)
         End Try
 
     End Function
@@ -150,7 +150,7 @@ Public Class dStockTransaction
 
             GetListForStockGenerate = OpenDataTable(myQuery)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetListForStockGenerate", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetListForStockGenerate", gModuleName)
         End Try
 
     End Function

@@ -34,7 +34,7 @@ Public Class dStopPayment
 
             GetDisplayList = OpenDataTable(myQuery, TableName)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetDisplayList", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetDisplayList", gModuleName)
         End Try
 
     End Function
@@ -48,7 +48,7 @@ Public Class dStopPayment
 
             GetRecordByAuto = OpenDataTable(myQuery, TableName)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetRecordByAuto", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetRecordByAuto", gModuleName)
         End Try
 
     End Function
@@ -66,7 +66,7 @@ Public Class dStopPayment
             GetRecord = OpenDataTable(myQuery, TableName)
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetRecord", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
 
     End Function
@@ -81,7 +81,7 @@ Public Class dStopPayment
             getRecordForAutho = OpenDataTable(myQuery, TableName)
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "getRecordForAutho", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "getRecordForAutho", gModuleName)
         End Try
 
     End Function
@@ -115,7 +115,7 @@ Public Class dStopPayment
             InsertUpdateRecord = UpdateDataTable(rs)
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
 
     End Function
@@ -137,7 +137,7 @@ Public Class dStopPayment
 
             Return True
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "DeleteReversalRecord", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "DeleteReversalRecord", gModuleName)
         End Try
 
     End Function
@@ -159,7 +159,7 @@ Public Class dStopPayment
             GetRecordForReversal = OpenDataTable(myQuery, TableName)
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "DeleteReversalRecord", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "DeleteReversalRecord", gModuleName)
         End Try
 
     End Function
@@ -198,7 +198,7 @@ Public Class dStopPayment
             End If
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetUnAuthorisedListForDayEnd", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetUnAuthorisedListForDayEnd", gModuleName)
         Finally
 
         End Try
@@ -219,7 +219,7 @@ Public Class dStopPayment
             myQuery += " Order By Auto"
             GetStopListToValidateInTrns = OpenDataTable(myQuery, TableName)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetStopListToValidateInTrns", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetStopListToValidateInTrns", gModuleName)
         End Try
     End Function
 End Class

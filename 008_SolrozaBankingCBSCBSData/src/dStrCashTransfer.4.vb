@@ -316,7 +316,7 @@ Partial Public Class dSTRCashTransfer
             Return OpenDataTable(strSql, "", True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCBSLPE", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCBSLPE", gModuleName, True)
         End Try
     End Function
 #End Region
@@ -462,7 +462,7 @@ Partial Public Class dSTRCashTransfer
             End If
             Return OpenDataTable(strSql, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCBSCBA", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCBSCBA", gModuleName, True)
         Finally
             ' This runs after the result has been read into the returned DataTable, so dropping
             ' CBSCBA here does not affect the rows handed back.

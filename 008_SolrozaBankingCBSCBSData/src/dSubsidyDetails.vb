@@ -22,7 +22,7 @@ Public Class dSubsidyDetails
             dtFrmRecord = OpenDataTable(myQuery, TableName)
             GetRecord = dtFrmRecord
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetRecord", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -32,7 +32,7 @@ Public Class dSubsidyDetails
         Try
             InsertUpdateRecord = UpdateDataTable(rs)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     Public Function GetList() As DataTable
@@ -42,7 +42,7 @@ Public Class dSubsidyDetails
             myQuery = "select * from SubsidyDetails where " & GetIsNullForSQL() & "(status,0) <> 9"
             GetList = OpenDataTable(myQuery, TableName)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetList", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
     Public Function GetRecordForReceive(ByVal pAcno As Double) As DataTable
@@ -56,7 +56,7 @@ Public Class dSubsidyDetails
                     " acno not in(select acno from SubsidyRecDetails)  and acno in(select acno from loandetails where " & GetIsNullForSQL() & "(Principle,0)<>0) and Acno = " & pAcno
             GetRecordForReceive = OpenDataTable(myQuery, TableName)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetRecordForReceive", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetRecordForReceive", gModuleName)
         End Try
     End Function
     Public Function GetSubsidyDetails(ByVal pAcno As Double) As DataTable
@@ -66,7 +66,7 @@ Public Class dSubsidyDetails
             myQuery = "Select s.*,d.* from SubsidySchemes S, SubsidyDetails D where s.code = d.SubsidyScheme and " & GetIsNullForSQL() & "(d.status,0) <> 9  and d.Acno=" & pAcno
             GetSubsidyDetails = OpenDataTable(myQuery, TableName)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetSubsidyDetails", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetSubsidyDetails", gModuleName)
         End Try
     End Function
     Public Function GetListInspectionAuthorised() As DataTable
@@ -81,7 +81,7 @@ Public Class dSubsidyDetails
 
             GetListInspectionAuthorised = OpenDataTable(myQuery, TableName)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetListInspectionAuthorised", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetListInspectionAuthorised", gModuleName)
         End Try
     End Function
     Public Function GetListForFeightAuthorised() As DataTable
@@ -95,7 +95,7 @@ Public Class dSubsidyDetails
 
             GetListForFeightAuthorised = OpenDataTable(myQuery, TableName)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetListForFeightAuthorised", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetListForFeightAuthorised", gModuleName)
         End Try
     End Function
 

@@ -96,9 +96,9 @@ Public Class dSupple
             Return OpenDataTable(SqlStr, TableName, True)
 
         Catch ex As Exception
-            ' Failures are passed to VSTLError with the method and module names, and what it
+            ' Failures are passed to LANVOVEXError with the method and module names, and what it
             ' returns is thrown.
-            Throw VSTLError(ex, "GetAccountTypeTotal", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAccountTypeTotal", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -236,7 +236,7 @@ Public Class dSupple
             Return OpenDataTable(strTemp.ToString, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckTBtally", gModuleName, True)
+            Throw LANVOVEXError(ex, "CheckTBtally", gModuleName, True)
         Finally
             strTemp = Nothing
         End Try
@@ -389,7 +389,7 @@ Public Class dSupple
             End If
             Return OpenDataTable(SqlStr, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "SuppleVouchers", gModuleName, True)
+            Throw LANVOVEXError(ex, "SuppleVouchers", gModuleName, True)
         End Try
     End Function
 
@@ -643,7 +643,7 @@ Public Class dSupple
             rsOpCashCrDr = rsData
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcTypeCurrencyWiseTotal", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAcTypeCurrencyWiseTotal", gModuleName, True)
         End Try
 
     End Function
@@ -670,7 +670,7 @@ Public Class dSupple
             End If
             Return OpenDataTable(strSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckCurrencyWiseTBTally", gModuleName, True)
+            Throw LANVOVEXError(ex, "CheckCurrencyWiseTBTally", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -693,7 +693,7 @@ Public Class dSupple
                      " and " & GetIsNullForSQL() & "(g.clearbalance,0)<>0 and u.code not in (select code from atmdetails) "
             Return OpenDataTable(strSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckTellerGLAcClosingBalance", gModuleName, True)
+            Throw LANVOVEXError(ex, "CheckTellerGLAcClosingBalance", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -722,13 +722,13 @@ Public Class dSupple
             End If
             Return OpenDataTable(strSql, "CashInTransit", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckCashInTransitAcCLBalToZero", gModuleName, True)
+            Throw LANVOVEXError(ex, "CheckCashInTransitAcCLBalToZero", gModuleName, True)
         End Try
     End Function
     ''' <summary>
     ''' Reads banknature from bankparameters. A DBNull result gives 0, and an Object of Nothing
     ''' also converts to 0 on return. Any other value is converted implicitly to Int16, so a
-    ''' non-numeric value throws and is rethrown through VSTLError.
+    ''' non-numeric value throws and is rethrown through LANVOVEXError.
     ''' </summary>
     Private Function getBankNature() As Int16
         Try
@@ -741,7 +741,7 @@ Public Class dSupple
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "getBankNature", gModuleName, True)
+            Throw LANVOVEXError(ex, "getBankNature", gModuleName, True)
         End Try
     End Function
 

@@ -17,13 +17,13 @@ Public Class dSuspiciousCustomer
             End If
             Return OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef dt As DataTable) As Boolean
         Try
             ' Both the inner and the outer handler wrap the error, so a failure passes through
-            ' VSTLError twice.
+            ' LANVOVEXError twice.
             Try
                 ' AutoId is numbered across the whole table, not per branch. Example: if the
                 ' highest AutoId is 7, two added rows get 8 and 9.
@@ -36,10 +36,10 @@ Public Class dSuspiciousCustomer
                 Next
                 Return UpdateDataTable(dt, True)
             Catch ex As Exception
-                Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+                Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
             End Try
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     Private Function GetNextCode() As Integer
@@ -53,7 +53,7 @@ Public Class dSuspiciousCustomer
             Return 1
         Catch ex As Exception
             GetNextCode = 0
-            Throw VSTLError(ex, "GetNextCode", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNextCode", gModuleName, True)
         Finally
             rs = Nothing
         End Try
@@ -89,7 +89,7 @@ Public Class dSuspiciousCustomer
             rs = OpenDataTable(strQuery, TableName, True)
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForSuspEntryAuthorisation", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForSuspEntryAuthorisation", gModuleName, True)
         End Try
     End Function
     Public Function IsSuspiciousCustomer(ByVal pCustNo As Long) As Boolean
@@ -106,7 +106,7 @@ Public Class dSuspiciousCustomer
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsSuspiciousCustomer", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsSuspiciousCustomer", gModuleName, True)
         Finally
         End Try
     End Function
@@ -129,7 +129,7 @@ Public Class dSuspiciousCustomer
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsSuspiciousMarkCustomer", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsSuspiciousMarkCustomer", gModuleName, True)
         End Try
     End Function
 End Class

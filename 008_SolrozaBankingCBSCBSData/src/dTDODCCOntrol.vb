@@ -21,7 +21,7 @@ Public Class dTDODCCOntrol
 			GetCurrency = OpenDataTable(sSQL, "Currency", True)
 		Catch ex As Exception
 			
-			Throw VSTLError(ex, "GetCurrency", gModuleName, True)
+			Throw LANVOVEXError(ex, "GetCurrency", gModuleName, True)
 		End Try
 	End Function
 	
@@ -33,7 +33,7 @@ Public Class dTDODCCOntrol
             Dim sSQL As String = "select Code,Alphacode from AccountType where (BaseType=5 or basetype=4) and UPPER(currencycode)='" & Code.ToUpper.Replace("'", "''") & "' "
             GetACType = OpenDataTable(sSQL, "AccountType", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetACType", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetACType", gModuleName, True)
         End Try
     End Function
 	
@@ -50,7 +50,7 @@ Public Class dTDODCCOntrol
             End If
         Catch ex As Exception
             rs = Nothing
-            Throw VSTLError(ex, "GetBaseType", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetBaseType", gModuleName, True)
         End Try
     End Function
 	
@@ -70,7 +70,7 @@ Public Class dTDODCCOntrol
 			GetRecord = OpenDataTable(sSQL, TableName, True)
 		Catch ex As Exception
 			
-			Throw VSTLError(ex, "GetRecord", gModuleName, True)
+			Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
 		End Try
 	End Function
 	
@@ -80,7 +80,7 @@ Public Class dTDODCCOntrol
 			InsertUpdateRecord = UpdateDataTable(rs, True)
 		Catch ex As Exception
 			
-			Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+			Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
 		End Try
 	End Function
 	
@@ -100,7 +100,7 @@ Public Class dTDODCCOntrol
 			GetList = OpenDataTable(SSQL, TableName, True)
 		Catch ex As Exception
 			
-			Throw VSTLError(ex, "GetList", gModuleName, True)
+			Throw LANVOVEXError(ex, "GetList", gModuleName, True)
 		End Try
 	End Function
 End Class

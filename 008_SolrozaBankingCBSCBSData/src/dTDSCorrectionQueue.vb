@@ -24,7 +24,7 @@ Public Class dTDSCorrectionQueue
             GetRecordByTDSAuto = OpenDataTable(sSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByTDSAuto", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByTDSAuto", gModuleName, True)
         End Try
     End Function
 
@@ -39,7 +39,7 @@ Public Class dTDSCorrectionQueue
             GetRecord = OpenDataTable(sSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -63,7 +63,7 @@ Public Class dTDSCorrectionQueue
             InsertUpdateRecord = UpdateDataTable(rs, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 End Class

@@ -33,7 +33,7 @@ Public Class dTDSExemption
 			Return OpenDataTable(sSql, TableName, True)
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetRecord", gModuleName, True)
+			Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
 		End Try
 	End Function
 
@@ -53,7 +53,7 @@ Public Class dTDSExemption
 			Return OpenDataTable(sSql, TableName, True)
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetRecord", gModuleName, True)
+			Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
 		End Try
 	End Function
 
@@ -69,7 +69,7 @@ Public Class dTDSExemption
 			Next
 			Return UpdateDataTable(rs, True)
 		Catch ex As Exception
-			Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+			Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
 		End Try
 	End Function
 
@@ -82,7 +82,7 @@ Public Class dTDSExemption
 			Return rsTDSExemption
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetList", gModuleName, True)
+			Throw LANVOVEXError(ex, "GetList", gModuleName, True)
 		End Try
 	End Function
 
@@ -129,7 +129,7 @@ Public Class dTDSExemption
 			Return rsTDSExemption
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetUnAuthorisedList", gModuleName, True)
+			Throw LANVOVEXError(ex, "GetUnAuthorisedList", gModuleName, True)
 		End Try
 	End Function
 
@@ -212,7 +212,7 @@ Public Class dTDSExemption
 			Return OpenDataTable(sSql, TableName, True)
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetListForFormPrinting", gModuleName, True)
+			Throw LANVOVEXError(ex, "GetListForFormPrinting", gModuleName, True)
 		Finally
 			' A name is only set when interest was requested. The table is dropped whether the
 			' query succeeded or threw.
@@ -239,7 +239,7 @@ Public Class dTDSExemption
 			End If
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "IsTDSExemption", gModuleName, True)
+			Throw LANVOVEXError(ex, "IsTDSExemption", gModuleName, True)
 		End Try
 	End Function
 
@@ -259,7 +259,7 @@ Public Class dTDSExemption
 			ExecuteQuery(sSql, True, 180)
 			Return True
 		Catch ex As Exception
-			Throw VSTLError(ex, "InitializeTDSExemption", gModuleName, True)
+			Throw LANVOVEXError(ex, "InitializeTDSExemption", gModuleName, True)
 		End Try
 	End Function
 
@@ -272,7 +272,7 @@ Public Class dTDSExemption
 			 " where code=" & lngCustNo
 			ExecuteQuery(sSql, True, 180)
 		Catch ex As Exception
-			Throw VSTLError(ex, "UpdateCustomerITCode", gModuleName, True)
+			Throw LANVOVEXError(ex, "UpdateCustomerITCode", gModuleName, True)
 		End Try
 	End Function
 

@@ -26,7 +26,7 @@ Public Class dTODEntryParameter
             End If
             Return OpenDataTable(strSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -45,7 +45,7 @@ Public Class dTODEntryParameter
             End If
             Return UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
 
     End Function
@@ -58,7 +58,7 @@ Public Class dTODEntryParameter
             strSQL = " select max(renewaldate) as renewaldate,max(docrenewaldate) docrenewaldate from limitaccount where acno =" & pAcno & " and status <> 9 "
             Return OpenDataTable(strSQL, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLimitDocRenewalDate", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetLimitDocRenewalDate", gModuleName, True)
         End Try
 
 
@@ -77,7 +77,7 @@ Public Class dTODEntryParameter
 
             ExecuteQuery(strsql, True, 180)
         Catch ex As Exception
-            Throw VSTLError(ex, "AddInApproval", gModuleName, True)
+            Throw LANVOVEXError(ex, "AddInApproval", gModuleName, True)
         End Try
 
 
@@ -103,7 +103,7 @@ Public Class dTODEntryParameter
             Return CShort(objMax)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLimitApprovalStatus", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetLimitApprovalStatus", gModuleName, True)
         End Try
     End Function
 
@@ -122,7 +122,7 @@ Public Class dTODEntryParameter
 
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "passLimitApproval", gModuleName, True)
+            Throw LANVOVEXError(ex, "passLimitApproval", gModuleName, True)
         End Try
     End Function
     Public Function RejectLimitApproval(ByVal pAcNo As Long, ByVal pLimitNo As Short) As Boolean
@@ -137,7 +137,7 @@ Public Class dTODEntryParameter
 
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "RejectLimitApproval", gModuleName, True)
+            Throw LANVOVEXError(ex, "RejectLimitApproval", gModuleName, True)
         End Try
     End Function
 

@@ -23,7 +23,7 @@ Public Class dTellerCashLimit
         Catch excep As Exception
 
             ' Errors are wrapped with the method and module name and rethrown, never swallowed.
-            Throw VSTLError(excep, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(excep, "GetRecord", gModuleName, True)
 
         End Try
     End Function
@@ -32,7 +32,7 @@ Public Class dTellerCashLimit
             Return UpdateDataTable(rs, True)
         Catch excep As Exception
 
-            Throw VSTLError(excep, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(excep, "InsertUpdateRecord", gModuleName, True)
 
 
         End Try
@@ -50,7 +50,7 @@ Public Class dTellerCashLimit
             Return OpenDataTable(sSql, TableName, True)
         Catch excep As Exception
 
-            Throw VSTLError(excep, "GetList", gModuleName, True)
+            Throw LANVOVEXError(excep, "GetList", gModuleName, True)
 
         End Try
     End Function
@@ -67,7 +67,7 @@ Public Class dTellerCashLimit
             Return OpenDataTable(sSql, TableName, True)
         Catch excep As Exception
 
-            Throw VSTLError(excep, "GetAuthorisedList", gModuleName, True)
+            Throw LANVOVEXError(excep, "GetAuthorisedList", gModuleName, True)
 
         End Try
 
@@ -86,7 +86,7 @@ Public Class dTellerCashLimit
             Return OpenDataTable(sSql, TableName, True)
         Catch excep As Exception
 
-            Throw VSTLError(excep, "GetRecordList", gModuleName, True)
+            Throw LANVOVEXError(excep, "GetRecordList", gModuleName, True)
 
         End Try
     End Function
@@ -104,7 +104,7 @@ Public Class dTellerCashLimit
 
         Catch excep As Exception
 
-            Throw VSTLError(excep, "UpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(excep, "UpdateRecord", gModuleName, True)
 
         End Try
     End Function

@@ -40,7 +40,7 @@ Public Class dTerminals
 			Return OpenDataTable(sSQL, TableName, True)
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetRecord", gModuleName, True)
+			Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
 		End Try
 	End Function
 
@@ -124,7 +124,7 @@ Public Class dTerminals
             Return 0
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTerminalNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetTerminalNo", gModuleName, True)
         End Try
     End Function
 
@@ -150,7 +150,7 @@ Public Class dTerminals
 				If InStr(exDbLock.Message.ToUpper, "VIOLATION OF PRIMARY KEY") > 0 And intRetryCount < 5 Then
 					intRetryCount += 1
 				Else
-					Throw VSTLError(exDbLock, "InsertUpdateRecord", gModuleName, True)
+					Throw LANVOVEXError(exDbLock, "InsertUpdateRecord", gModuleName, True)
 				End If
 			End Try
 		Loop
@@ -174,7 +174,7 @@ Public Class dTerminals
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "TotalTerminals", gModuleName, True)
+            Throw LANVOVEXError(ex, "TotalTerminals", gModuleName, True)
         End Try
     End Function
 
@@ -197,7 +197,7 @@ Public Class dTerminals
             strQry = strQry & " order by code"
             Return OpenDataTable(strQry, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 
@@ -210,7 +210,7 @@ Public Class dTerminals
 			Return OpenDataTable(sSQLString, TableName, True)
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetNodeFromCashierNo", gModuleName, True)
+			Throw LANVOVEXError(ex, "GetNodeFromCashierNo", gModuleName, True)
 		End Try
 
 	End Function
@@ -228,7 +228,7 @@ Public Class dTerminals
                 End If
             End If
 		Catch Exc As Exception
-			Throw VSTLError(Exc, "GetCashierTypeByCashierNo", gModuleName, True)
+			Throw LANVOVEXError(Exc, "GetCashierTypeByCashierNo", gModuleName, True)
 		End Try
 	End Function
 
@@ -257,7 +257,7 @@ Public Class dTerminals
 			Return OpenDataTable(strSQLString, TableName, True)
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetBusyTerminalsList", gModuleName, True)
+			Throw LANVOVEXError(ex, "GetBusyTerminalsList", gModuleName, True)
 		End Try
 
 	End Function
@@ -277,7 +277,7 @@ Public Class dTerminals
             Return OpenDataTable(strQuery, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCashierList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCashierList", gModuleName, True)
         End Try
     End Function
 
@@ -297,7 +297,7 @@ Public Class dTerminals
 
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetTerminalCurrencyCode", gModuleName, True)
+			Throw LANVOVEXError(ex, "GetTerminalCurrencyCode", gModuleName, True)
 		End Try
 		Return retsult
 	End Function
@@ -308,7 +308,7 @@ Public Class dTerminals
             Return IIf(ExecuteScalar("select count(*) from terminals where code= " & intTerminalNumber, True) > 0, True, False)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsTerminalExists", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsTerminalExists", gModuleName, True)
         End Try
     End Function
 
@@ -317,7 +317,7 @@ Public Class dTerminals
         Try
             Return ExecuteScalar("select " & GetIsNullForSQL() & "(terminalno,0) from loginlog where auto =(select max(Auto) from LoginLog where userid=" & userid & ")", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLastLoggedInUser", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetLastLoggedInUser", gModuleName, True)
         End Try
     End Function
 
@@ -338,7 +338,7 @@ Public Class dTerminals
             End If
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateUserForTerminal", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateUserForTerminal", gModuleName, True)
         End Try
     End Function
 
@@ -351,7 +351,7 @@ Public Class dTerminals
             Return True
 
         Catch ex As Exception
-			Throw VSTLError(ex, "UpdateBrCodeCurrinTerminal", gModuleName, True)
+			Throw LANVOVEXError(ex, "UpdateBrCodeCurrinTerminal", gModuleName, True)
 		End Try
 
 	End Function
@@ -372,7 +372,7 @@ Public Class dTerminals
 				End If
 			End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "IsTerminalExistWithIP", gModuleName, True)
+			Throw LANVOVEXError(ex, "IsTerminalExistWithIP", gModuleName, True)
 		Finally
 		End Try
 	End Function
@@ -392,7 +392,7 @@ Public Class dTerminals
 				End If
 			End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "IsTerminalExistWithIP", gModuleName, True)
+			Throw LANVOVEXError(ex, "IsTerminalExistWithIP", gModuleName, True)
 		Finally
 		End Try
 	End Function
@@ -412,7 +412,7 @@ Public Class dTerminals
 				End If
 			End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "IsTerminalExistWithMacAdd", gModuleName, True)
+			Throw LANVOVEXError(ex, "IsTerminalExistWithMacAdd", gModuleName, True)
 		Finally
 		End Try
 	End Function
@@ -437,7 +437,7 @@ Public Class dTerminals
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsUserMappedWithTerminal", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsUserMappedWithTerminal", gModuleName, True)
         Finally
         End Try
     End Function
@@ -454,7 +454,7 @@ Public Class dTerminals
 
             Return OpenDataTable(strQuery, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "getListforTerminalInsert", gModuleName, True)
+            Throw LANVOVEXError(ex, "getListforTerminalInsert", gModuleName, True)
         End Try
 
     End Function
@@ -486,7 +486,7 @@ Public Class dTerminals
             ExecuteQuery(strSelect, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "uploadTerminalMst", gModuleName, True)
+            Throw LANVOVEXError(ex, "uploadTerminalMst", gModuleName, True)
         End Try
     End Function
 

@@ -19,7 +19,7 @@ Public Class dThirdPartyMapping
 
             Return OpenDataTable(sQuery, TableName, True)
         Catch Err As Exception
-            Throw VSTLError(Err, "GetList", gModuleName, True)
+            Throw LANVOVEXError(Err, "GetList", gModuleName, True)
         End Try
     End Function
     Public Function GetRecord(ByVal pAuto As Integer, Optional ByRef sQuery As Object = Nothing) As DataTable
@@ -36,7 +36,7 @@ Public Class dThirdPartyMapping
 
             Return OpenDataTable(strSql, TableName, True)
         Catch Err As Exception
-            Throw VSTLError(Err, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(Err, "GetRecord", gModuleName, True)
         End Try
 
     End Function
@@ -45,7 +45,7 @@ Public Class dThirdPartyMapping
         Try
             Return UpdateDataTable(rs, True)
         Catch Err As Exception
-            Throw VSTLError(Err, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(Err, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -62,7 +62,7 @@ Public Class dThirdPartyMapping
             Return Val(objDT.Rows(0).Item("Auto"))
 
         Catch Err As Exception
-            Throw VSTLError(Err, "AutoNo", gModuleName, True)
+            Throw LANVOVEXError(Err, "AutoNo", gModuleName, True)
         End Try
 
     End Function
@@ -81,7 +81,7 @@ Public Class dThirdPartyProductMaster
 
             Return OpenDataTable(sQuery, TableName, True)
         Catch Err As Exception
-            Throw VSTLError(Err, "GetList", gModuleName, True)
+            Throw LANVOVEXError(Err, "GetList", gModuleName, True)
         End Try
     End Function
 
@@ -93,7 +93,7 @@ Public Class dThirdPartyProductMaster
 
             Return OpenDataTable(sQuery, TableName, True)
         Catch Err As Exception
-            Throw VSTLError(Err, "GetList", gModuleName, True)
+            Throw LANVOVEXError(Err, "GetList", gModuleName, True)
         End Try
     End Function
 
@@ -109,7 +109,7 @@ Public Class dThirdPartyProductMaster
 
             Return OpenDataTable(sQuery, TableName, True)
         Catch Err As Exception
-            Throw VSTLError(Err, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(Err, "GetRecord", gModuleName, True)
         End Try
 
     End Function
@@ -136,7 +136,7 @@ Public Class dThirdPartyProductMaster
             Return blnReturn
 
         Catch Err As Exception
-            Throw VSTLError(Err, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(Err, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -154,7 +154,7 @@ Public Class dMFScheme
 
             Return OpenDataTable(sQuery, TableName, True)
         Catch Err As Exception
-            Throw VSTLError(Err, "GetList", gModuleName, True)
+            Throw LANVOVEXError(Err, "GetList", gModuleName, True)
         End Try
     End Function
     Public Function GetList(ByVal pSubType As Integer) As DataTable
@@ -168,7 +168,7 @@ Public Class dMFScheme
             End If
             Return OpenDataTable(sQuery, TableName, True)
         Catch Err As Exception
-            Throw VSTLError(Err, "GetList", gModuleName, True)
+            Throw LANVOVEXError(Err, "GetList", gModuleName, True)
         End Try
     End Function
 
@@ -184,7 +184,7 @@ Public Class dMFScheme
 
             Return OpenDataTable(sQuery, TableName, True)
         Catch Err As Exception
-            Throw VSTLError(Err, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(Err, "GetRecord", gModuleName, True)
         End Try
 
     End Function
@@ -210,7 +210,7 @@ Public Class dMFScheme
             Return blnReturn
 
         Catch Err As Exception
-            Throw VSTLError(Err, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(Err, "InsertUpdateRecord", gModuleName, True)
         End Try
 
     End Function
@@ -229,7 +229,7 @@ Public Class dThumbImpressions
 
             Return OpenDataTable(strSql, TableName, True)
         Catch Err As Exception
-            Throw VSTLError(Err, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(Err, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -254,7 +254,7 @@ Public Class dThumbImpressions
             Return blnReturn
 
         Catch Err As Exception
-            Throw VSTLError(Err, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(Err, "InsertUpdateRecord", gModuleName, True)
         End Try
 
     End Function
@@ -267,7 +267,7 @@ Public Class dThumbImpressions
 
             Return OpenDataTable(strSql, TableName, True)
         Catch Err As Exception
-            Throw VSTLError(Err, "GetListByBatchId", gModuleName, True)
+            Throw LANVOVEXError(Err, "GetListByBatchId", gModuleName, True)
         End Try
 
     End Function
@@ -278,7 +278,7 @@ Public Class dThumbImpressions
             ' under one batch shares this value.
             Return GetNextAutoNo(TableName, "BatchId")
         Catch Err As Exception
-            Throw VSTLError(Err, "GetNextBatchId", gModuleName, True)
+            Throw LANVOVEXError(Err, "GetNextBatchId", gModuleName, True)
         End Try
     End Function
 
@@ -303,7 +303,7 @@ Public Class dThumbImpressions
 
             Return OpenDataTable(sSql, TableName, True)
         Catch Err As Exception
-            Throw VSTLError(Err, "GetListForSignatories", gModuleName, True)
+            Throw LANVOVEXError(Err, "GetListForSignatories", gModuleName, True)
         End Try
     End Function
 
@@ -316,7 +316,7 @@ Public Class dThumbImpressions
 
             Return OpenDataTable(sSql, TableName, True)
         Catch Err As Exception
-            Throw VSTLError(Err, "GetListForCustomer", gModuleName, True)
+            Throw LANVOVEXError(Err, "GetListForCustomer", gModuleName, True)
         End Try
     End Function
 
@@ -329,7 +329,7 @@ Public Class dThumbImpressions
 
             Return OpenDataTable(sSql, TableName, True)
         Catch Err As Exception
-            Throw VSTLError(Err, "GetListForUser", gModuleName, True)
+            Throw LANVOVEXError(Err, "GetListForUser", gModuleName, True)
         End Try
     End Function
 
@@ -355,7 +355,7 @@ Public Class dThumbImpressions
             strQry = strQry & " Order By Acno,BatchId Desc, Auto Desc"
             Return OpenDataTable(strQry, TableName, True)
         Catch Err As Exception
-            Throw VSTLError(Err, "GetListForTransactions", gModuleName, True)
+            Throw LANVOVEXError(Err, "GetListForTransactions", gModuleName, True)
         End Try
     End Function
 
@@ -380,7 +380,7 @@ Public Class dThumbImpressions
             End If
 
         Catch Err As Exception
-            Throw VSTLError(Err, "IsSignatoryThumbUnAuthorised", gModuleName, True)
+            Throw LANVOVEXError(Err, "IsSignatoryThumbUnAuthorised", gModuleName, True)
         End Try
 
     End Function
@@ -407,7 +407,7 @@ Public Class dThumbImpressions
             End If
 
         Catch Err As Exception
-            Throw VSTLError(Err, "IsUserThumbUnAuthorised", gModuleName, True)
+            Throw LANVOVEXError(Err, "IsUserThumbUnAuthorised", gModuleName, True)
         End Try
 
     End Function
@@ -435,7 +435,7 @@ Public Class dThumbImpressions
             End If
 
         Catch Err As Exception
-            Throw VSTLError(Err, "IsCustomerThumbUnAuthorised", gModuleName, True)
+            Throw LANVOVEXError(Err, "IsCustomerThumbUnAuthorised", gModuleName, True)
         End Try
 
     End Function
@@ -454,7 +454,7 @@ Public Class dThumbImpressions
             blnReturn = True
             Return blnReturn
         Catch Err As Exception
-            Throw VSTLError(Err, "UpdateStatus", gModuleName, True)
+            Throw LANVOVEXError(Err, "UpdateStatus", gModuleName, True)
         End Try
     End Function
 
@@ -468,7 +468,7 @@ Public Class dThumbImpressions
                 " and t.EntryType=" & pEntryType
             Return OpenDataTable(strQry, "", True)
         Catch Err As Exception
-            Throw VSTLError(Err, "GetListForThumbAuthorisation", gModuleName, True)
+            Throw LANVOVEXError(Err, "GetListForThumbAuthorisation", gModuleName, True)
         End Try
     End Function
 
@@ -482,7 +482,7 @@ Public Class dThumbImpressions
 
             Return OpenDataTable(strQry, "", True)
         Catch Err As Exception
-            Throw VSTLError(Err, "GetListForFPAuthorisation", gModuleName, True)
+            Throw LANVOVEXError(Err, "GetListForFPAuthorisation", gModuleName, True)
         End Try
     End Function
 
@@ -509,7 +509,7 @@ Public Class dThumbImpressions
                 End If
             End If
         Catch Err As Exception
-            Throw VSTLError(Err, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(Err, "GetRecord", gModuleName, True)
         End Try
     End Function
 End Class

@@ -64,7 +64,7 @@ Partial Public Class dTrialBalance
                 ExecuteQuery(strExec, False, 180)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "CreateTable", gModuleName, True)
+            Throw LANVOVEXError(ex, "CreateTable", gModuleName, True)
         End Try
     End Sub
 
@@ -115,7 +115,7 @@ Partial Public Class dTrialBalance
                 ExecuteQuery(strExec, False, 180)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "CreateTableNew", gModuleName, True)
+            Throw LANVOVEXError(ex, "CreateTableNew", gModuleName, True)
         End Try
     End Sub
 End Class

@@ -5,7 +5,7 @@ Imports Microsoft.VisualBasic
 Imports System.Data
 Imports System.Data.OracleClient
 Imports System.Exception
-Imports Solroza.Banking.CBS.Functions.basGen
+Imports Solroza.Banking.CBS.CBSData.basGen
 
 #End Region
 
@@ -432,7 +432,7 @@ Partial Public Class dTrialBalance
         Catch ex As Exception
             ' Rows already saved through UpdateDataTableOpenConn stay saved when a later step
             ' fails. The error is wrapped and rethrown.
-            Throw VSTLError(ex, "CreateExpenseSide", gModuleName, True)
+            Throw LANVOVEXError(ex, "CreateExpenseSide", gModuleName, True)
 
         Finally
 

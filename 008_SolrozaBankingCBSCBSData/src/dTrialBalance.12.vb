@@ -640,9 +640,9 @@ Partial Public Class dTrialBalance
 
             Exit Sub
         Catch ex As Exception
-            ' Any failure is rethrown through VSTLError tagged with this method's name. Rows
+            ' Any failure is rethrown through LANVOVEXError tagged with this method's name. Rows
             ' already saved by UpdateDataTableOpenConn remain in the table.
-            Throw VSTLError(ex, "CreateExpenseSideNew", gModuleName, True)
+            Throw LANVOVEXError(ex, "CreateExpenseSideNew", gModuleName, True)
         Finally
             ' This runs on both success and failure, including after Exit Sub, and releases every
             ' working table.

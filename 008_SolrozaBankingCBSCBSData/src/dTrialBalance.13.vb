@@ -479,7 +479,7 @@ Partial Public Class dTrialBalance
                 End If
             Next
         Catch ex As Exception
-            Throw VSTLError(ex, "CreateIncomeSide", gModuleName, True)
+            Throw LANVOVEXError(ex, "CreateIncomeSide", gModuleName, True)
         Finally
             ' Only in-memory tables are released here; the work table created at the start
             ' stays in the database. These run on error too.

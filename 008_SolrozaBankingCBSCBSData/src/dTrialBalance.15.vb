@@ -408,7 +408,7 @@ Partial Public Class dTrialBalance
             ' Flag then SrNo keeps each side's rows together.
             Return OpenDataTable("Select * from " & strMainTable & " Order By Flag,SrNo", strMainTable, False)
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateProfitLoss", gModuleName, True)
+            Throw LANVOVEXError(ex, "GenerateProfitLoss", gModuleName, True)
         Finally
             ' Only tables without a leading '#' are dropped here; '#' tables belong to the SQL
             ' Server session.

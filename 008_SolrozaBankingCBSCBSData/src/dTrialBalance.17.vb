@@ -46,7 +46,7 @@ Partial Public Class dTrialBalance
                 ExecuteQuery(strQuery, False, 180)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "AdjustCurrDiffInAcNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "AdjustCurrDiffInAcNo", gModuleName, True)
         Finally
             If Not rsCurrAdjAcNo Is Nothing Then
                 rsCurrAdjAcNo.Clear()
@@ -104,7 +104,7 @@ Partial Public Class dTrialBalance
             End If
             dtSP_TBDetails = dtSP_TB
         Catch ex As Exception
-            Throw VSTLError(ex, "Proc_TrialBalance_SP", gModuleName, True)
+            Throw LANVOVEXError(ex, "Proc_TrialBalance_SP", gModuleName, True)
         Finally
             ' The connection, command and adapter are released whether Fill succeeds or throws.
             If Not cnSP_TB Is Nothing Then
@@ -143,7 +143,7 @@ Partial Public Class dTrialBalance
             End If
             Return daAdapter
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDataAdapter", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetDataAdapter", gModuleName, True)
         Finally
             ' Return has already taken the adapter reference, so clearing the local does not
             ' affect the caller.
@@ -448,7 +448,7 @@ Partial Public Class dTrialBalance
 
             GetTblPL = OpenDataTable(strQuery, strTempTable, False)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTblPL", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetTblPL", gModuleName, True)
         Finally
             ' Runs on success and on failure. The result has already been read into GetTblPL
             ' before this drop.

@@ -627,7 +627,7 @@ uptabl:         Do While True
             Return dt
 
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GenerateTrialBalanceWithPL", gModuleName, True)
+            Throw LANVOVEXError(Ex, "GenerateTrialBalanceWithPL", gModuleName, True)
         Finally
             ' Only tables without the # prefix are dropped here, which are the Oracle permanent
             ' tables. Local # tables end with their session.

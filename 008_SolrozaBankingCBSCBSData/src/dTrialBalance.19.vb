@@ -607,7 +607,7 @@ Partial Public Class dTrialBalance
         Catch ex As Exception
             ' The error is wrapped and rethrown. Finally still drops the work tables and closes
             ' the connection.
-            Throw VSTLError(ex, "GetTrialBalanceForFenvelor", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetTrialBalanceForFenvelor", gModuleName, True)
 
         Finally
             'CBS-663 remove the Trial Balance Table Creation

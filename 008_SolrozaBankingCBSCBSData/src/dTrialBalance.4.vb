@@ -56,7 +56,7 @@ Partial Public Class dTrialBalance
             UpdateDataTableOpenConn(rsTrialBal)
 
         Catch objExcep As Exception
-            Throw VSTLError(objExcep, "AdjustValueDating", gModuleName, True)
+            Throw LANVOVEXError(objExcep, "AdjustValueDating", gModuleName, True)
         Finally
             If Not rsTrn Is Nothing Then
                 rsTrn.Clear()
@@ -98,7 +98,7 @@ Partial Public Class dTrialBalance
             AdjustCurrency = UpdateDataTableOpenConn(rsTrialBal)
 
         Catch exExcep As Exception
-            Throw VSTLError(exExcep, "AdjustCurrency", gModuleName, True)
+            Throw LANVOVEXError(exExcep, "AdjustCurrency", gModuleName, True)
         Finally
             If Not rsTrialBal Is Nothing Then
                 rsTrialBal.Clear()
@@ -150,7 +150,7 @@ Partial Public Class dTrialBalance
             Next
 
         Catch objExcep As Exception
-            Throw VSTLError(objExcep, "CheckContraAccount", gModuleName, True)
+            Throw LANVOVEXError(objExcep, "CheckContraAccount", gModuleName, True)
         Finally
             If Not rsTrialBal Is Nothing Then
                 rsTrialBal.Clear()
@@ -207,7 +207,7 @@ Partial Public Class dTrialBalance
             Next
 
         Catch objExcep As Exception
-            Throw VSTLError(objExcep, "CheckContraAccountNew", gModuleName, True)
+            Throw LANVOVEXError(objExcep, "CheckContraAccountNew", gModuleName, True)
         Finally
             If Not rsTrialBal Is Nothing Then
                 rsTrialBal.Clear()

@@ -540,7 +540,7 @@ Partial Public Class dTrialBalance
             Next
         Catch ex As Exception
             ' Errors are rethrown wrapped with this method's name and gModuleName.
-            Throw VSTLError(ex, "CreateLiabilitySide", gModuleName, True)
+            Throw LANVOVEXError(ex, "CreateLiabilitySide", gModuleName, True)
         Finally
             If Not rsBalanceSheet Is Nothing Then
                 rsBalanceSheet.Clear()

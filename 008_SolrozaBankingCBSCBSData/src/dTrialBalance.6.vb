@@ -628,7 +628,7 @@ Partial Public Class dTrialBalance
         Catch ex As Exception
             ' Any failure is wrapped and rethrown. The Finally block releases every table
             ' either way.
-            Throw VSTLError(ex, "CreateLiabilitySideNew", gModuleName, True)
+            Throw LANVOVEXError(ex, "CreateLiabilitySideNew", gModuleName, True)
         Finally
             If rsTemp1 IsNot Nothing Then
                 rsTemp1.Clear()

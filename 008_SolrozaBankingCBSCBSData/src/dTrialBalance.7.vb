@@ -28,7 +28,7 @@ Partial Public Class dTrialBalance
             Return False
         Catch ex As Exception
             ' Wraps the error with the function and module names and rethrows it.
-            Throw VSTLError(ex, "GroupIsSubGroup", gModuleName, True)
+            Throw LANVOVEXError(ex, "GroupIsSubGroup", gModuleName, True)
         End Try
     End Function
 

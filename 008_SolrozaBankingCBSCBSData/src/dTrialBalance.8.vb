@@ -502,7 +502,7 @@ Partial Public Class dTrialBalance
                 End If
             Next
         Catch ex As Exception
-            Throw VSTLError(ex, "CreateAssetSide", gModuleName, True)
+            Throw LANVOVEXError(ex, "CreateAssetSide", gModuleName, True)
         Finally
             If Not tblBranch Is Nothing Then
                 tblBranch.Clear()

@@ -24,7 +24,7 @@ Public Class dTrnAdvanceDetails
             End If
             Return OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -33,7 +33,7 @@ Public Class dTrnAdvanceDetails
             ' No key is assigned here. Added rows must already carry TrnDate and dailyAuto.
             Return UpdateDataTable(rs)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 

@@ -27,7 +27,7 @@ Public Class dTrnAuctionEntry
                     "(Status,0) <> 9 "
             GetRecord = OpenDataTable(mQry, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 #End Region
@@ -37,7 +37,7 @@ Public Class dTrnAuctionEntry
         Try
             InsertUpdateRecord = UpdateDataTable(rs)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 #End Region
@@ -56,7 +56,7 @@ Public Class dTrnAuctionEntry
             End If
             GetAutoNo = rs.Rows(0).Item(0)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAutoNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAutoNo", gModuleName, True)
         End Try
     End Function
 #End Region
@@ -68,7 +68,7 @@ Public Class dTrnAuctionEntry
             mQry = "Select * from TrnAuctionEntry where " & GetIsNullForSQL() & "(Status,0)<>9 and BranchCode=" & mBranchCode
             GetList = OpenDataTable(mQry, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 #End Region
@@ -117,7 +117,7 @@ Public Class dTrnAuctionEntry
 
             GetUnAuthorisedList = OpenDataTable(mQry, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedList", gModuleName, True)
         End Try
     End Function
 #End Region
@@ -133,7 +133,7 @@ Public Class dTrnAuctionEntry
             ExecuteQuery(mQry, True, 180)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateNullSelectedAmount", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateNullSelectedAmount", gModuleName, True)
         End Try
     End Function
 #End Region
@@ -159,7 +159,7 @@ Public Class dTrnAuctionEntry
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "checkIfUnAuthoRecExist", gModuleName, True)
+            Throw LANVOVEXError(ex, "checkIfUnAuthoRecExist", gModuleName, True)
         End Try
     End Function
 #End Region
@@ -173,7 +173,7 @@ Public Class dTrnAuctionEntry
         Try
             blnCheckBidFormNumber = CheckBidFormNumber(pBidFormNum, pAuctionNum, mBranchCode, 0)
         Catch ex As Exception
-            Throw VSTLError(ex, "checkIfUnAuthoRecExist", gModuleName, True)
+            Throw LANVOVEXError(ex, "checkIfUnAuthoRecExist", gModuleName, True)
         End Try
         Return blnCheckBidFormNumber
 
@@ -199,7 +199,7 @@ Public Class dTrnAuctionEntry
                 blnCheckBidFormNumber = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "checkIfUnAuthoRecExist", gModuleName, True)
+            Throw LANVOVEXError(ex, "checkIfUnAuthoRecExist", gModuleName, True)
         End Try
         Return blnCheckBidFormNumber
     End Function
@@ -231,7 +231,7 @@ Public Class dTrnAuctionEntry
             End If
             Return blnIsSettlementPendingForLicenceNo
         Catch ex As Exception
-            Throw VSTLError(ex, "IsSettlementPendingForLicenceNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsSettlementPendingForLicenceNo", gModuleName, True)
         End Try
     End Function
 #End Region
@@ -277,7 +277,7 @@ Public Class dTrnAuctionEntry
 
             getListForSettlementAmount = OpenDataTable(strQuery, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "getListForSettlementAmount", gModuleName, True)
+            Throw LANVOVEXError(ex, "getListForSettlementAmount", gModuleName, True)
         End Try
 
     End Function

@@ -17,7 +17,7 @@ Public Class dTrnAudit
             sSelectString = GetSelectQuery(TableName) & " Where AuditSrNo = " & pAuditNo & " and msgidcode = " & MTI
             GetRecord = OpenDataTable(sSelectString, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -35,7 +35,7 @@ Public Class dTrnAudit
             Next
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -56,7 +56,7 @@ Public Class dTrnAudit
             End If
         Catch ex As Exception
             GetMaxAuto = 0
-            Throw VSTLError(ex, "GetMaxAuto", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetMaxAuto", gModuleName, True)
         End Try
     End Function
 
@@ -71,7 +71,7 @@ Public Class dTrnAudit
             sQuery = "Select " & GetFieldNames(TableName) & " from TRNAUDIT where auditsrno = " & pReferanceNo & " and MsgIDCode = " & OrgMTI
             GetRecordByRefNo = OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByRefNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByRefNo", gModuleName, True)
         End Try
     End Function
 
@@ -288,7 +288,7 @@ Public Class dTrnAudit
             Return objPrinter.m_Report
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordsForDates", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordsForDates", gModuleName, True)
         End Try
     End Function
 
@@ -304,7 +304,7 @@ Public Class dTrnAudit
                     " and retrievalrefno = '" & Replace(OriginalRefNo, "'", "''") & "' and trndate > getdate() - 2 "
             GetRecordForReversal = OpenDataTable(sSelectString, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -320,7 +320,7 @@ Public Class dTrnAudit
                     " and acno = " & OriginalACNO.ToString() & " and trndate > getdate() - 2 "
             GetRecordForReversalbyACNO = OpenDataTable(sSelectString, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -363,7 +363,7 @@ Public Class dTrnAudit
             GetIssuerTransactions = OpenDataTable(sSelectString, "", True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetIssuerTransactions", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetIssuerTransactions", gModuleName, True)
         End Try
 
     End Function
@@ -401,7 +401,7 @@ Public Class dTrnAudit
             GetAcquirerTransactions = OpenDataTable(sSelectString, "", True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcquirerTransactions", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAcquirerTransactions", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -430,7 +430,7 @@ Public Class dTrnAudit
             GetONUSTransactions = OpenDataTable(sSelectString, "", True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetONUSTransactions", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetONUSTransactions", gModuleName, True)
         End Try
 
     End Function

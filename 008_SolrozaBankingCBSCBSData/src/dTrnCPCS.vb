@@ -25,7 +25,7 @@ Public Class dTrnCPCS
             Dim sQuery As String = dbHelper.GetSelectQuery(TableName) & " WHERE Auto=" & pAutoNo
             dt = OpenDataTable(sQuery, TableName, True)
         Catch expErr As Exception
-            Throw VSTLError(expErr, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(expErr, "GetRecord", gModuleName, True)
         End Try
 
         Return dt
@@ -46,7 +46,7 @@ Public Class dTrnCPCS
                 dt = OpenDataTable(sQuery, TableName, True)
             End If
         Catch expErr As Exception
-            Throw VSTLError(expErr, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(expErr, "GetRecord", gModuleName, True)
         End Try
 
         Return dt
@@ -68,7 +68,7 @@ Public Class dTrnCPCS
             Next
             blnSaved = UpdateDataTable(dt, True)
         Catch expErr As Exception
-            Throw VSTLError(expErr, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(expErr, "InsertUpdateRecord", gModuleName, True)
         End Try
 
         Return blnSaved

@@ -18,7 +18,7 @@ Public Class dTrnCashDetails
             sSelectString = "select " & GetFieldNames(TableName) & " from TRNCASHDETAILS where UPPER(tokenid)='" & Replace(sTokenId.ToUpper, "'", "''") & "' and trndate='" & CDate(vTrnDate).ToString(SQLDATEFORMAT(False)) & "' and" & " branchcode=" & iBranchId & " and" & " (cashiernumber is null or cashiernumber=0)"
             GetRecordByTokenId = OpenDataTable(sSelectString, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByTokenId", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByTokenId", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -34,7 +34,7 @@ Public Class dTrnCashDetails
             End If
             GetRecord = OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -45,7 +45,7 @@ Public Class dTrnCashDetails
         Try
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 End Class

@@ -29,7 +29,7 @@ Public Class dTrnClearingAscii
             End If
             GetRecord = OpenDataTable(sQuery, TableName, True)
         Catch expErr As Exception
-            Throw VSTLError(expErr, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(expErr, "GetRecord", gModuleName, True)
         End Try
 
     End Function
@@ -46,7 +46,7 @@ Public Class dTrnClearingAscii
             Next
             blnSaved = UpdateDataTable(rs, True)
         Catch expErr As Exception
-            Throw VSTLError(expErr, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(expErr, "InsertUpdateRecord", gModuleName, True)
         End Try
         InsertUpdateRecord = blnSaved
     End Function
@@ -70,7 +70,7 @@ Public Class dTrnClearingAscii
             End If
 
         Catch expErr As Exception
-            Throw VSTLError(expErr, "GetNextBatchSrNo", gModuleName, True)
+            Throw LANVOVEXError(expErr, "GetNextBatchSrNo", gModuleName, True)
         End Try
     End Function
     'To generate the seq. no for the Batch details
@@ -89,7 +89,7 @@ Public Class dTrnClearingAscii
             End If
 
         Catch expErr As Exception
-            Throw VSTLError(expErr, "GetNextBatchId", gModuleName, True)
+            Throw LANVOVEXError(expErr, "GetNextBatchId", gModuleName, True)
         End Try
     End Function
 
@@ -104,7 +104,7 @@ Public Class dTrnClearingAscii
             GetIsNullForSQL() & "(InValid,0)=0 AND " & GetIsNullForSQL() & "(Authorised,0)=0 ORDER BY BatchSrNo"
             GetValidListByBatchId = OpenDataTable(sSql, TableName, True)
         Catch expErr As Exception
-            Throw VSTLError(expErr, "GetValidListByBatchId", gModuleName, True)
+            Throw LANVOVEXError(expErr, "GetValidListByBatchId", gModuleName, True)
         End Try
     End Function
 
@@ -117,7 +117,7 @@ Public Class dTrnClearingAscii
             lgBranchId & " AND BatchId=" & lgBatchId & " AND InValid=1 ORDER BY BatchSrNo"
             GetInValidListByBatchId = OpenDataTable(sSql, TableName, True)
         Catch expErr As Exception
-            Throw VSTLError(expErr, "GetInValidListByBatchId", gModuleName, True)
+            Throw LANVOVEXError(expErr, "GetInValidListByBatchId", gModuleName, True)
         End Try
     End Function
 
@@ -133,7 +133,7 @@ Public Class dTrnClearingAscii
             GetIsNullForSQL() & "(Invalid,0)=0 AND " & "BranchCode=" & lgBranchId & " GROUP BY BatchId"
             GetListForAuthorisation = OpenDataTable(sSql, TableName, True)
         Catch expErr As Exception
-            Throw VSTLError(expErr, "GetListForAuthorisation", gModuleName, True)
+            Throw LANVOVEXError(expErr, "GetListForAuthorisation", gModuleName, True)
         End Try
     End Function
     Function BuildRsForAsciiRpt(ByVal pBranchId As Integer, ByVal pFClgType As Short, ByVal pTClgType As Short, ByVal pFClgDate As Date, ByVal pTClgDate As Date) As DataTable
@@ -152,7 +152,7 @@ Public Class dTrnClearingAscii
             Return OpenDataTable(sQuery, TableName, True)
 
         Catch expErr As Exception
-            Throw VSTLError(expErr, "BuildRsForAsciiRpt", gModuleName, True)
+            Throw LANVOVEXError(expErr, "BuildRsForAsciiRpt", gModuleName, True)
         End Try
 
     End Function

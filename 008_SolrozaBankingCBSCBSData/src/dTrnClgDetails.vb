@@ -28,7 +28,7 @@ Public Class dTrnClgDetails
             End If
             GetRecord = OpenDataTable(sQuery, TableName, True)
         Catch expErr As Exception
-            Throw VSTLError(expErr, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(expErr, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -38,7 +38,7 @@ Public Class dTrnClgDetails
             ' new rows before saving.
             Return UpdateDataTable(rs, True)
         Catch expErr As Exception
-            Throw VSTLError(expErr, "InswertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(expErr, "InswertUpdateRecord", gModuleName, True)
         End Try
     End Function
 End Class

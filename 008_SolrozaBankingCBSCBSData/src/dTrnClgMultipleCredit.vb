@@ -28,7 +28,7 @@ Public Class dTrnClgMultipleCredit
             End If
             GetRecord = OpenDataTable(sQuery, TableName, True)
         Catch expErr As Exception
-            Throw VSTLError(expErr, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(expErr, "GetRecord", gModuleName, True)
         End Try
 
     End Function
@@ -48,7 +48,7 @@ Public Class dTrnClgMultipleCredit
             Next
             blnok = UpdateDataTable(rs, True)
         Catch expErr As Exception
-            Throw VSTLError(expErr, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(expErr, "InsertUpdateRecord", gModuleName, True)
         End Try
         Return blnok
     End Function
@@ -62,7 +62,7 @@ Public Class dTrnClgMultipleCredit
             rs = OpenDataTable(sSql, TableName, True)
             GetNextCreditSrNo = CShort(IIf(IsDBNull(rs.Rows(0)(0)), 1, rs.Rows(0)(0)))
         Catch expErr As Exception
-            Throw VSTLError(expErr, "GetNextCreditSrNo", gModuleName, True)
+            Throw LANVOVEXError(expErr, "GetNextCreditSrNo", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -74,7 +74,7 @@ Public Class dTrnClgMultipleCredit
             sSql = "select creditid from TRNCLGMULTIPLECREDIT where branchcode=" & BranchID & " and auto=" & iRecNo & " and trndate='" & GetDateStringForSQL(CDate(vTrnDate), False) & "'"
             GetList = OpenDataTable(sSql, TableName, True)
         Catch expErr As Exception
-            Throw VSTLError(expErr, "GetList", gModuleName, True)
+            Throw LANVOVEXError(expErr, "GetList", gModuleName, True)
         End Try
     End Function
 End Class

@@ -31,7 +31,7 @@ Public Class dTrnCrossCurrency
             End If
             dt = OpenDataTable(sCrossQuery, TableName, True)
         Catch expErr As Exception
-            Throw VSTLError(expErr, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(expErr, "GetRecord", gModuleName, True)
         End Try
         Return dt
     End Function
@@ -40,7 +40,7 @@ Public Class dTrnCrossCurrency
         Try
             blnSaved = UpdateDataTable(dt, True)
         Catch expErr As Exception
-            Throw VSTLError(expErr, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(expErr, "InsertUpdateRecord", gModuleName, True)
         End Try
         Return blnSaved
     End Function
@@ -61,7 +61,7 @@ Public Class dTrnCrossCurrency
                 blnDeleted = True
             End If
         Catch expErr As Exception
-            Throw VSTLError(expErr, "RejectEntry", gModuleName, True)
+            Throw LANVOVEXError(expErr, "RejectEntry", gModuleName, True)
         End Try
         Return blnDeleted
     End Function
@@ -81,7 +81,7 @@ Public Class dTrnCrossCurrency
                 blnDeleted = True
             End If
         Catch expErr As Exception
-            Throw VSTLError(expErr, "RejectTransferBatch", gModuleName, True)
+            Throw LANVOVEXError(expErr, "RejectTransferBatch", gModuleName, True)
         End Try
         Return blnDeleted
     End Function

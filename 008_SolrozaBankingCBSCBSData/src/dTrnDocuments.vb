@@ -15,7 +15,7 @@ Public Class dTrnDocuments
             sCriteria = "select " & dbHelper.GetFieldNames(TableName) & " From TrnDocuments where Auto = " & pAuto
             rsOpen = OpenDataTable(sCriteria, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
         Return rsOpen
     End Function
@@ -39,7 +39,7 @@ Public Class dTrnDocuments
             End If
             Return OpenDataTable(sCriteria, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDocumentListForTrn", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetDocumentListForTrn", gModuleName, True)
         End Try
     End Function
 
@@ -60,7 +60,7 @@ Public Class dTrnDocuments
             Next
             bln = UpdateDataTable(dt)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
         Return bln
     End Function
@@ -78,7 +78,7 @@ Public Class dTrnDocuments
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveDocument", gModuleName, True)
+            Throw LANVOVEXError(ex, "RemoveDocument", gModuleName, True)
         End Try
     End Function
 
@@ -122,7 +122,7 @@ Public Class dTrnDocuments
             rsOpen = OpenDataTable(sCriteria, TableName, True)
             Return rsOpen
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDocumentListForAutho", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetDocumentListForAutho", gModuleName, True)
         End Try
     End Function
 
@@ -153,7 +153,7 @@ Public Class dTrnDocuments
             End If
             PassRejectDocument = False
         Catch ex As Exception
-            Throw VSTLError(ex, "PassRejectDocument", gModuleName, True)
+            Throw LANVOVEXError(ex, "PassRejectDocument", gModuleName, True)
         End Try
     End Function
 

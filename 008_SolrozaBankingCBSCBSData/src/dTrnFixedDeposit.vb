@@ -7,7 +7,7 @@ Imports CBSData.basDesktop
 
 ''' <summary>
 ''' Data access for TRNFIXEDDEPOSIT. Every public method builds its SQL here and, on any
-''' exception, rethrows the result of VSTLError, tagged with the method name and gModuleName.
+''' exception, rethrows the result of LANVOVEXError, tagged with the method name and gModuleName.
 ''' </summary>
 Public Class dTrnFixedDeposit
     Inherits DataCommon
@@ -37,7 +37,7 @@ Public Class dTrnFixedDeposit
             GetRecord = OpenDataTable(sQuery, TableName, True)
 
         Catch excep As Exception
-            Throw VSTLError(excep, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(excep, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -63,7 +63,7 @@ Public Class dTrnFixedDeposit
             GetRecordByAcNoDepNo = OpenDataTable(sQuery, TableName, True)
 
         Catch excep As Exception
-            Throw VSTLError(excep, "GetRecordByAcNoDepNo", gModuleName, True)
+            Throw LANVOVEXError(excep, "GetRecordByAcNoDepNo", gModuleName, True)
         End Try
 
     End Function
@@ -82,7 +82,7 @@ Public Class dTrnFixedDeposit
             GetRecordByAuto = OpenDataTable(sQuery, TableName, True)
 
         Catch excep As Exception
-            Throw VSTLError(excep, "GetRecordByAuto", gModuleName, True)
+            Throw LANVOVEXError(excep, "GetRecordByAuto", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -103,7 +103,7 @@ Public Class dTrnFixedDeposit
             Next
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch excep As Exception
-            Throw VSTLError(excep, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(excep, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -120,7 +120,7 @@ Public Class dTrnFixedDeposit
         Try
 
             ' Rows(0) assumes the branch exists. With no branch row this throws, and the error
-            ' is rethrown through VSTLError.
+            ' is rethrown through LANVOVEXError.
             dt = bmd.GetRecord(pBranchCode, Nothing)
             If Not IsDBNull(dt.Rows(0).Item("UserDeptWiseAutho")) Then
                 ' Department-wise authorisation applies only when the branch flag is exactly
@@ -160,7 +160,7 @@ Public Class dTrnFixedDeposit
             GetUnAuthorisedExtensionList = OpenDataTable(sQuery, TableName, True)
 
         Catch excep As Exception
-            Throw VSTLError(excep, "GetUnAuthorisedExtensionList", gModuleName, True)
+            Throw LANVOVEXError(excep, "GetUnAuthorisedExtensionList", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -204,7 +204,7 @@ Public Class dTrnFixedDeposit
             GetUnAuthorisedDepDtList = OpenDataTable(sQuery, TableName, True)
 
         Catch excep As Exception
-            Throw VSTLError(excep, "GetUnAuthorisedDepDtList", gModuleName, True)
+            Throw LANVOVEXError(excep, "GetUnAuthorisedDepDtList", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -247,7 +247,7 @@ Public Class dTrnFixedDeposit
             GetUnAuthorisedAcNoChangeList = OpenDataTable(sQuery, TableName, True)
 
         Catch excep As Exception
-            Throw VSTLError(excep, "GetUnAuthorisedAcNoChangeList", gModuleName, True)
+            Throw LANVOVEXError(excep, "GetUnAuthorisedAcNoChangeList", gModuleName, True)
         End Try
     End Function
 
@@ -290,7 +290,7 @@ Public Class dTrnFixedDeposit
             GetUnAuthorisedConvList = OpenDataTable(sQuery, TableName, True)
 
         Catch excep As Exception
-            Throw VSTLError(excep, "GetUnAuthorisedConvList", gModuleName, True)
+            Throw LANVOVEXError(excep, "GetUnAuthorisedConvList", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -316,7 +316,7 @@ Public Class dTrnFixedDeposit
                 End If
             End If
         Catch excep As Exception
-            Throw VSTLError(excep, "GetUnAuthorisedRenewalList", gModuleName, True)
+            Throw LANVOVEXError(excep, "GetUnAuthorisedRenewalList", gModuleName, True)
         End Try
     End Function
 
@@ -357,7 +357,7 @@ Public Class dTrnFixedDeposit
 
 
         Catch excep As Exception
-            Throw VSTLError(excep, "GetUnAuthorisedRenewalList", gModuleName, True)
+            Throw LANVOVEXError(excep, "GetUnAuthorisedRenewalList", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -396,7 +396,7 @@ Public Class dTrnFixedDeposit
 
 
         Catch excep As Exception
-            Throw VSTLError(excep, "GetUnAuthorisedRDReversal", gModuleName, True)
+            Throw LANVOVEXError(excep, "GetUnAuthorisedRDReversal", gModuleName, True)
         End Try
     End Function
 
@@ -436,7 +436,7 @@ Public Class dTrnFixedDeposit
 
 
         Catch excep As Exception
-            Throw VSTLError(excep, "GetUnAuthorisedFDIntReversal", gModuleName, True)
+            Throw LANVOVEXError(excep, "GetUnAuthorisedFDIntReversal", gModuleName, True)
         End Try
     End Function
 
@@ -483,7 +483,7 @@ Public Class dTrnFixedDeposit
             End If
 
         Catch excep As Exception
-            Throw VSTLError(excep, "GetIntPaidDetailsForAcNoDate", gModuleName, True)
+            Throw LANVOVEXError(excep, "GetIntPaidDetailsForAcNoDate", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -505,7 +505,7 @@ Public Class dTrnFixedDeposit
             GetIntPaidDtlsForAcNoDt = dt
 
         Catch excep As Exception
-            Throw VSTLError(excep, "GetIntPaidDtlsForAcNoDt", gModuleName, True)
+            Throw LANVOVEXError(excep, "GetIntPaidDtlsForAcNoDt", gModuleName, True)
         End Try
     End Function
 
@@ -528,7 +528,7 @@ Public Class dTrnFixedDeposit
             GetFDIntCrToAcNo = dt
 
         Catch excep As Exception
-            Throw VSTLError(excep, "GetFDIntCrToAcNo", gModuleName, True)
+            Throw LANVOVEXError(excep, "GetFDIntCrToAcNo", gModuleName, True)
         End Try
     End Function
 
@@ -573,7 +573,7 @@ Public Class dTrnFixedDeposit
 
 
         Catch excep As Exception
-            Throw VSTLError(excep, "GetUnAuthorisedFDRateChange", gModuleName, True)
+            Throw LANVOVEXError(excep, "GetUnAuthorisedFDRateChange", gModuleName, True)
         End Try
     End Function
 
@@ -601,7 +601,7 @@ Public Class dTrnFixedDeposit
             UpdateDailyAutoDet = ExecuteQuery(sQuery, True, 180)
 
         Catch excep As Exception
-            Throw VSTLError(excep, "UpdateDailyAutoDet", gModuleName, True)
+            Throw LANVOVEXError(excep, "UpdateDailyAutoDet", gModuleName, True)
         End Try
     End Function
 
@@ -625,7 +625,7 @@ Public Class dTrnFixedDeposit
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAllDepositNosForIntPayDetailsUpdate", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAllDepositNosForIntPayDetailsUpdate", gModuleName, True)
         End Try
     End Function
 
@@ -670,7 +670,7 @@ Public Class dTrnFixedDeposit
             GetUnAuthorisedFDRenewalRequest = OpenDataTable(sQuery, TableName, True)
 
         Catch excep As Exception
-            Throw VSTLError(excep, "GetUnAuthorisedFDRenewalRequest", gModuleName, True)
+            Throw LANVOVEXError(excep, "GetUnAuthorisedFDRenewalRequest", gModuleName, True)
         End Try
     End Function
 

@@ -21,7 +21,7 @@ Public Class dTrnForwardClgMultipleCredit
             End If
             Return OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 #End Region
@@ -40,7 +40,7 @@ Public Class dTrnForwardClgMultipleCredit
                 End If
             Next
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 #End Region
@@ -56,13 +56,13 @@ Public Class dTrnForwardClgMultipleCredit
             Dim rsOpen As DataTable = OpenDataTable(sCriteria, TableName, True)
             If rsOpen.Rows.Count <> 0 Then
                 ' CShort throws OverflowException above 32767, and the catch rethrows it through
-                ' VSTLError.
+                ' LANVOVEXError.
                 GetNextCreditSrNo = CShort(IIf(IsDBNull(rsOpen.Rows(0)(0)), 1, rsOpen.Rows(0)(0)))
                 Exit Function
             End If
             rsOpen = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 #End Region
@@ -77,7 +77,7 @@ Public Class dTrnForwardClgMultipleCredit
             Dim rsOpen As DataTable = OpenDataTable(sCriteria, TableName, True)
             Return rsOpen
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 

@@ -19,7 +19,7 @@ Public Class dTrnGovernment
             End If
             Return OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 #End Region
@@ -30,7 +30,7 @@ Public Class dTrnGovernment
             ' ChallanNo is not set here, so the caller has to put it on the rows before saving.
             Return UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 #End Region
@@ -48,7 +48,7 @@ Public Class dTrnGovernment
             End If
             rsOpen = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextChallanNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNextChallanNo", gModuleName, True)
         End Try
     End Function
 #End Region

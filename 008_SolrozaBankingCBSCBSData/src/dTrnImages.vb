@@ -22,7 +22,7 @@ Public Class dTrnImages
             End If
             oData = OpenDataTable(sSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
         Return oData
     End Function
@@ -35,7 +35,7 @@ Public Class dTrnImages
             sSQL = "select branchcode, trndate, auto, acno, personname, filename, trntime,birthyear, nicnumber, passportno, refautono,PassportFileName,NicFileName,RecNo from trnimages where UPPER(personname) like N'%" & iPersonName.Replace("'", "''").ToUpper & "%'"
             Return OpenDataTable(sSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListSearchPersonName", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListSearchPersonName", gModuleName, True)
         End Try
     End Function
 
@@ -132,7 +132,7 @@ Public Class dTrnImages
             Return OpenDataTable(strSql, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListBySpecificCriteria", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListBySpecificCriteria", gModuleName, True)
         End Try
     End Function
 
@@ -154,7 +154,7 @@ Public Class dTrnImages
             Next
             bln = UpdateDataTable(dt)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
         Return bln
     End Function
@@ -170,7 +170,7 @@ Public Class dTrnImages
             End If
             rsOpen = OpenDataTable(sSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByRecNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByRecNo", gModuleName, True)
         End Try
         Return rsOpen
     End Function
@@ -187,7 +187,7 @@ Public Class dTrnImages
                 GetNextRecNo = 1
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextRecNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNextRecNo", gModuleName, True)
         End Try
     End Function
 
@@ -209,7 +209,7 @@ Public Class dTrnImages
             Return OpenDataTable(sSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 

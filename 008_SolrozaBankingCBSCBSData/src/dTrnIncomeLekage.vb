@@ -18,7 +18,7 @@ Public Class dTrnIncomeLekage
             ' The built query stays local, so a ByRef sQuery is never written back here.
             GetRecord = OpenDataTable(sql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -26,7 +26,7 @@ Public Class dTrnIncomeLekage
         Try
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 End Class

@@ -18,7 +18,7 @@ Public Class dTrnLoanDetails
             End If
             GetRecord = OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -27,7 +27,7 @@ Public Class dTrnLoanDetails
             'returns True in case of successful updation, false otherwise.
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -50,7 +50,7 @@ Public Class dTrnLoanDetails
 
             GetDataForLoanIntTallyRep = OpenDataTable(strSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDataForLoanIntTallyRep", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetDataForLoanIntTallyRep", gModuleName, True)
         End Try
     End Function
     Public Function GetDataForLoanIntTallyRep1(ByVal AddCloseLoan As Boolean, ByVal ShowZero As Boolean, ByVal pFromAcType As Double, ByVal pToAcType As Double, Optional ByVal mCurrencyCode As String = "") As DataTable
@@ -82,7 +82,7 @@ Public Class dTrnLoanDetails
 
             GetDataForLoanIntTallyRep1 = OpenDataTable(strBalance, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDataForLoanIntTallyRep", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetDataForLoanIntTallyRep", gModuleName, True)
         End Try
     End Function
 
@@ -107,7 +107,7 @@ Public Class dTrnLoanDetails
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToRevertIntAppAmt", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListToRevertIntAppAmt", gModuleName, True)
         End Try
     End Function
 
@@ -125,7 +125,7 @@ Public Class dTrnLoanDetails
             blnTrans = ExecuteQuery(strsql, True, 180) <> 0
             UpdateRevertIntAppAmt = blnTrans
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateRevertIntAppAmt", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateRevertIntAppAmt", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -149,7 +149,7 @@ Public Class dTrnLoanDetails
             UpdateAppraisalAndRisk = blnTrans
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateAppraisalAndRisk", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateAppraisalAndRisk", gModuleName, True)
         End Try
     End Function
 End Class

@@ -16,7 +16,7 @@ Public Class dTrnLocker
             End If
             GetRecord = OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -24,7 +24,7 @@ Public Class dTrnLocker
         Try
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
 
     End Function
@@ -76,7 +76,7 @@ Public Class dTrnLocker
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLastLockerTrnDetails", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetLastLockerTrnDetails", gModuleName, True)
         End Try
     End Function
 

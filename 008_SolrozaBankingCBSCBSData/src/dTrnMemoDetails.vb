@@ -16,7 +16,7 @@ Public Class dTrnMemoDetails
             End If
             GetRecord = OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -36,7 +36,7 @@ Public Class dTrnMemoDetails
             blnTrans = UpdateDataTable(rs, True)
             InsertUpdateRecord = blnTrans
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -49,7 +49,7 @@ Public Class dTrnMemoDetails
 
             GetRecordByDailyAuto = OpenDataTable(strSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "", gModuleName, True)
+            Throw LANVOVEXError(ex, "", gModuleName, True)
         End Try
     End Function
 

@@ -30,7 +30,7 @@ Public Class dTrnMultiplePayOrder
                                  "WHERE TrnDate=d.TrnDate AND BranchCode=d.BranchCode AND Status=0)"
             dt = OpenDataTable(str, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetGLAccountTransactionsList", gModuleName)
+            Throw LANVOVEXError(ex, "GetGLAccountTransactionsList", gModuleName)
         End Try
         Return dt
     End Function
@@ -50,7 +50,7 @@ Public Class dTrnMultiplePayOrder
             Next
             bResult = UpdateDataTable(dt, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "AddRecords", gModuleName)
+            Throw LANVOVEXError(ex, "AddRecords", gModuleName)
         End Try
         Return bResult
     End Function
@@ -62,7 +62,7 @@ Public Class dTrnMultiplePayOrder
             strGetQuery = strGetQuery & " WHERE 1=2"
             dt = OpenDataTable(strGetQuery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetEmptyDataTable", gModuleName)
+            Throw LANVOVEXError(ex, "GetEmptyDataTable", gModuleName)
         End Try
         Return dt
     End Function
@@ -85,7 +85,7 @@ Public Class dTrnMultiplePayOrder
             sQuery = sbChkBooksList.ToString
             dt = OpenDataTable(sQuery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthoDisplay", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForAuthoDisplay", gModuleName)
         End Try
         Return dt
     End Function
@@ -101,7 +101,7 @@ Public Class dTrnMultiplePayOrder
             ExecuteQuery(strUpdate)
             bResult = True
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkStatusAsPassOrReject", gModuleName)
+            Throw LANVOVEXError(ex, "MarkStatusAsPassOrReject", gModuleName)
         End Try
         Return bResult
     End Function
@@ -112,7 +112,7 @@ Public Class dTrnMultiplePayOrder
             strGetQuery = strGetQuery & " WHERE Status=0 AND BatchAuto=" & pBatchAutoNo
             dt = OpenDataTable(strGetQuery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordsByBatchAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordsByBatchAuto", gModuleName)
         End Try
         Return dt
     End Function
@@ -130,7 +130,7 @@ Public Class dTrnMultiplePayOrder
 
             dt = OpenDataTable(sQuery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedList", gModuleName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedList", gModuleName)
         End Try
         Return dt
     End Function
@@ -168,7 +168,7 @@ Public Class dTrnMultiplePayOrder
                 bResult = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkDailyTrnGLAcRecAsRejected", gModuleName)
+            Throw LANVOVEXError(ex, "MarkDailyTrnGLAcRecAsRejected", gModuleName)
         End Try
         Return bResult
     End Function
@@ -181,7 +181,7 @@ Public Class dTrnMultiplePayOrder
             ExecuteQuery(strUpdate)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateDDPODailyAuto", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateDDPODailyAuto", gModuleName)
         End Try
     End Function
 End Class

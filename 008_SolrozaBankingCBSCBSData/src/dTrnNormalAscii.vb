@@ -26,7 +26,7 @@ Public Class dTrnNormalAscii
             End If
             dtTemp = OpenDataTable(sQuery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
         Return dtTemp
     End Function
@@ -44,7 +44,7 @@ Public Class dTrnNormalAscii
             Next
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -63,7 +63,7 @@ Public Class dTrnNormalAscii
             End If
             Return 1
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextBatchSrNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetNextBatchSrNo", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -82,7 +82,7 @@ Public Class dTrnNormalAscii
             End If
             Return 1
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextBatchId", gModuleName)
+            Throw LANVOVEXError(ex, "GetNextBatchId", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -101,7 +101,7 @@ Public Class dTrnNormalAscii
                                                " AND " & GetIsNullForSQL() & "(Status,0)<>9 AND " & GetIsNullForSQL() & "(InValid,0)=0 AND " & GetIsNullForSQL() & "(Authorised,0)=0 ORDER BY BatchSrNo"
             dtTemp = OpenDataTable(sQuery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetValidListByBatchId", gModuleName)
+            Throw LANVOVEXError(ex, "GetValidListByBatchId", gModuleName)
         End Try
         Return dtTemp
     End Function
@@ -120,7 +120,7 @@ Public Class dTrnNormalAscii
                                                " AND " & GetIsNullForSQL() & "(InValid,0)=1 ORDER BY BatchSrNo"
             dtTemp = OpenDataTable(sQuery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetInValidListByBatchId", gModuleName)
+            Throw LANVOVEXError(ex, "GetInValidListByBatchId", gModuleName)
         End Try
         Return dtTemp
     End Function
@@ -145,7 +145,7 @@ Public Class dTrnNormalAscii
                                                " AND " & GetIsNullForSQL() & "(Status,0)<>9 AND " & GetIsNullForSQL() & "(Authorised,0)=0 ORDER BY BatchSrNo"
             dtTemp = OpenDataTable(sQuery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
         Return dtTemp
     End Function
@@ -166,7 +166,7 @@ Public Class dTrnNormalAscii
                      " GROUP BY T.BatchID,A.Acno,A.Name"
             dt = OpenDataTable(sQuery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthorisation", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForAuthorisation", gModuleName)
         End Try
         Return dt
     End Function
@@ -186,7 +186,7 @@ Public Class dTrnNormalAscii
                                   " AND " & GetIsNullForSQL() & "(T.InValid,0)=1 AND T.CrDr=3 GROUP BY T.BatchID"
             dtTemp = OpenDataTable(sQuery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
         Return dtTemp
     End Function
@@ -206,7 +206,7 @@ Public Class dTrnNormalAscii
                                    " AND " & GetIsNullForSQL() & "(T.InValid,0)=0 AND T.CrDr=3 GROUP BY T.BatchID"
             dtTemp = OpenDataTable(sQuery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
         Return dtTemp
     End Function
@@ -226,7 +226,7 @@ Public Class dTrnNormalAscii
                       & " AND " & GetIsNullForSQL() & "(T.Authorised,0)=0 AND T.PrimaryAcno=A.Acno"
             dtTemp = OpenDataTable(sQuery, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
         Return dtTemp
     End Function
@@ -256,7 +256,7 @@ Public Class dTrnNormalAscii
                 dtTemp = OpenDataTable(sQuery, TableName)
                 Return dtTemp
             Catch ex As Exception
-                Throw VSTLError(ex, "GetRecord", gModuleName)
+                Throw LANVOVEXError(ex, "GetRecord", gModuleName)
             End Try
         Finally
             ' The return value is taken before Finally runs, so clearing the local here does not

@@ -30,7 +30,7 @@ Public Class dTrnPensionPayment
             GetRecord = OpenDataTable(sQuery1, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -53,7 +53,7 @@ Public Class dTrnPensionPayment
             GetRecordByDailyAuto = OpenDataTable(sQuery1, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByDailyAuto", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByDailyAuto", gModuleName, True)
         End Try
     End Function
 
@@ -78,7 +78,7 @@ Public Class dTrnPensionPayment
             InsertUpdateRecord = UpdateDataTable(dt, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     Public Function GetList(ByVal pBranchCode As Integer, _
@@ -92,7 +92,7 @@ Public Class dTrnPensionPayment
 
             GetList = OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 

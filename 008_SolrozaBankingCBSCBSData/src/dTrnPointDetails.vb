@@ -29,7 +29,7 @@ Public Class dTrnPointDetails
             End If
             GetRecord = OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -41,7 +41,7 @@ Public Class dTrnPointDetails
             InsertUpdateRecord = UpdateDataTable(rs, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     Public Function GetCrLineNoOfUnits(ByVal pCrLineNo As String, _
@@ -73,7 +73,7 @@ Public Class dTrnPointDetails
                      GetDateStringForSQL(pTDate, False) & "'  Group by t.CrLineNo,b.Title Order by t.CrLineNo "
             GetCrLineNoOfUnits = OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCrLineNoOfUnits", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetCrLineNoOfUnits", gModuleName, True)
         End Try
     End Function
 
@@ -105,7 +105,7 @@ Public Class dTrnPointDetails
                      ",at.BaseType ,at.AccountName,at.AlphaCode  order by at.BaseType "
             GetAcTypeWiseNoOfUnit = OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcTypeWiseNoOfUnit", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAcTypeWiseNoOfUnit", gModuleName, True)
         End Try
     End Function
 
@@ -149,7 +149,7 @@ Public Class dTrnPointDetails
             End If
             GetBrCodeWiseNoOfUnit = OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBrCodeWiseNoOfUnit", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetBrCodeWiseNoOfUnit", gModuleName, True)
         End Try
     End Function
 

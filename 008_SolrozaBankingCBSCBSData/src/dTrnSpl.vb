@@ -31,7 +31,7 @@ Public Class dTrnSpl
             End If
             mRsGet = OpenDataTable(mStrSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
         GetRecord = mRsGet
         Exit Function
@@ -48,7 +48,7 @@ Public Class dTrnSpl
         Try
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
         Exit Function
 
@@ -57,7 +57,7 @@ Public Class dTrnSpl
     ''' <summary>
     ''' The match is case-insensitive, because both sides are upper-cased. The caller supplies any %
     ''' or _ wildcards. Single quotes are doubled so the literal stays closed. A Nothing
-    ''' pParticulars raises an error on ToUpper, which is rethrown through VSTLError.
+    ''' pParticulars raises an error on ToUpper, which is rethrown through LANVOVEXError.
     ''' </summary>
     Public Function GetRecordByParticulars(ByVal pParticulars As String, Optional ByRef sQuery As Object = Nothing) As DataTable
 
@@ -74,7 +74,7 @@ Public Class dTrnSpl
             End If
             mRsGet = OpenDataTable(mStrSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByParticulars", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByParticulars", gModuleName, True)
         End Try
         GetRecordByParticulars = mRsGet
         Exit Function
@@ -500,7 +500,7 @@ Public Class dTrnSpl
 
             mRsGet = OpenDataTable(mSqlQuery, "TrnMonthly", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMofAcTrnsForDAB", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetMofAcTrnsForDAB", gModuleName, True)
         Finally
             ' OpenDataTable has already read the result by the time these drops run, including
             ' after Exit Try.
@@ -532,7 +532,7 @@ Public Class dTrnSpl
             End If
             mRsGet = OpenDataTable(mStrSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
         GetRecordByChequeNo = mRsGet
         Exit Function
@@ -555,7 +555,7 @@ Public Class dTrnSpl
 
             mRsGet = OpenDataTable(mStrSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
         GetAcDetails = mRsGet
         Exit Function
@@ -574,7 +574,7 @@ Public Class dTrnSpl
             mStrSQL = "select AcNo,Name from accounts where " & GetIsNullForSQL() & "(ismof,0)=1 and status<>9 and authorised=0"
             mRsGet = OpenDataTable(mStrSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMofAccountsList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetMofAccountsList", gModuleName, True)
         End Try
         GetMofAccountsList = mRsGet
         Exit Function
@@ -599,7 +599,7 @@ Public Class dTrnSpl
             End If
             mRsGet = OpenDataTable(mStrSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMofAcTypeList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetMofAcTypeList", gModuleName, True)
         End Try
 
         GetMofAcTypeList = mRsGet
@@ -623,7 +623,7 @@ Public Class dTrnSpl
             pRefNoRequired = Val(mRsGet.Rows(0)("RefNoRequired").ToString)
             pRefNoUnique = Val(mRsGet.Rows(0)("RefNoUnique").ToString)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBankRefNoParameters", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetBankRefNoParameters", gModuleName, True)
         End Try
         Exit Sub
     End Sub
@@ -635,7 +635,7 @@ Public Class dTrnSpl
             mStrSQL = "Select " & dbHelper.GetFieldNames("TrnPurposeDetails") & " from TrnPurposeDetails where BankRefNo=" & pBankRefNo
             mRsGet = OpenDataTable(mStrSQL, "TrnPurposeDetails", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
         GetPurposeDetailsByRefNo = mRsGet
         Exit Function
@@ -662,7 +662,7 @@ Public Class dTrnSpl
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordTrnPurposeDetails", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordTrnPurposeDetails", gModuleName, True)
         End Try
         ' The function result is never assigned, so it always returns False. Results come only
         ' through the ByRef outputs.
@@ -695,7 +695,7 @@ Public Class dTrnSpl
             InsertUpdateTrnPurposeDetails = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateTrnPurposeDetails", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateTrnPurposeDetails", gModuleName, True)
         End Try
         Exit Function
     End Function

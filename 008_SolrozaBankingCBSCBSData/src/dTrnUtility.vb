@@ -3,7 +3,7 @@ Imports System
 
 ''' <summary>
 ''' Data access for TrnUtility records and the CIB reports. Every public method that catches
-''' rethrows through VSTLError with its own name and gModuleName.
+''' rethrows through LANVOVEXError with its own name and gModuleName.
 ''' </summary>
 Public Class dTrnUtility
     Inherits DataCommon
@@ -35,7 +35,7 @@ Public Class dTrnUtility
             Return OpenDataTable(mQry, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
 
         End Try
     End Function
@@ -49,7 +49,7 @@ Public Class dTrnUtility
             Return UpdateDataTable(rs)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -117,7 +117,7 @@ Public Class dTrnUtility
             Return OpenDataTable(mSQL.ToString)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDataForCIB_DDBC", gModuleName)
+            Throw LANVOVEXError(ex, "GetDataForCIB_DDBC", gModuleName)
         Finally
             Try
                 DropView(mCIBViewName, True)
@@ -331,7 +331,7 @@ Public Class dTrnUtility
             Return OpenDataTable(mSQL.ToString)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDataForCIB_Party", gModuleName)
+            Throw LANVOVEXError(ex, "GetDataForCIB_Party", gModuleName)
         Finally
             ' The '#' work tables on SQL Server belong to the session, so they are not dropped
             ' by name here; cnClose is called instead.
@@ -518,7 +518,7 @@ Public Class dTrnUtility
             Return OpenDataTable(mSQL.ToString)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDataForCIB_TD", gModuleName)
+            Throw LANVOVEXError(ex, "GetDataForCIB_TD", gModuleName)
         Finally
             DropTableExist(mTempTable1)
             DropTableExist(mTempTable2)
@@ -646,7 +646,7 @@ Public Class dTrnUtility
                 ' Each segment ends with " union ", and dropping the last 6 characters removes
                 ' the trailing "union ". When nothing was appended (pFDate after pTDate and
                 ' pTDate not the working date), the string is empty and Substring throws;
-                ' VSTLError wraps the exception.
+                ' LANVOVEXError wraps the exception.
                 mSQL = mSQL.Substring(0, mSQL.Length - 6)
 
                 Select Case DBType
@@ -670,7 +670,7 @@ Public Class dTrnUtility
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CreateTempViewForCIB", gModuleName)
+            Throw LANVOVEXError(ex, "CreateTempViewForCIB", gModuleName)
         Finally
         End Try
 EndFunction:
@@ -835,7 +835,7 @@ EndFunction:
             Return OpenDataTable(mSQL.ToString)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDataForSBCashDep_Party", gModuleName)
+            Throw LANVOVEXError(ex, "GetDataForSBCashDep_Party", gModuleName)
 
         Finally
             If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then

@@ -31,7 +31,7 @@ Public Class dTrnVATPayment
             End If
             Return OpenDataTable(sSQL, TableName)
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetRecord", gModuleName))
+            Throw (LANVOVEXError(ex, "GetRecord", gModuleName))
         End Try
     End Function
 
@@ -40,7 +40,7 @@ Public Class dTrnVATPayment
         Try
             Return UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw (VSTLError(ex, "InsertUpdateRecord", gModuleName))
+            Throw (LANVOVEXError(ex, "InsertUpdateRecord", gModuleName))
         End Try
     End Function
 
@@ -56,7 +56,7 @@ Public Class dTrnVATPayment
                        "and " & GetIsNullForSQL & "(status,0) <> 9 "
             Return OpenDataTable(strQuery, TableName)
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetListForDatenBranch", gModuleName))
+            Throw (LANVOVEXError(ex, "GetListForDatenBranch", gModuleName))
         End Try
     End Function
     ''' <summary>
@@ -69,7 +69,7 @@ Public Class dTrnVATPayment
                        "where " & GetIsNullForSQL & "(status,0) <> 9 "
             Return OpenDataTable(strQuery, TableName)
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetList", gModuleName))
+            Throw (LANVOVEXError(ex, "GetList", gModuleName))
         End Try
     End Function
 
@@ -97,7 +97,7 @@ Public Class dTrnVATPayment
             ' True is returned even when no row matched; only an exception signals failure.
             Return True
         Catch ex As Exception
-            Throw (VSTLError(ex, "InsUpdForGov", gModuleName))
+            Throw (LANVOVEXError(ex, "InsUpdForGov", gModuleName))
         End Try
 
     End Function
@@ -118,7 +118,7 @@ Public Class dTrnVATPayment
                           " and b.branchcode=" & BranchID
             Return OpenDataTable(strQuery, TableName)
         Catch ex As Exception
-            Throw (VSTLError(ex, "RsForBankPayRegister", gModuleName))
+            Throw (LANVOVEXError(ex, "RsForBankPayRegister", gModuleName))
         End Try
 
     End Function
@@ -158,7 +158,7 @@ Public Class dTrnVATPayment
                         " group by paymentdate,paymentbank,paymentbranch,paymentremarks, u.AlphaCode"
             dtList = OpenDataTable(strQuery, TableName)
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetListForPayToGovAuto", gModuleName))
+            Throw (LANVOVEXError(ex, "GetListForPayToGovAuto", gModuleName))
         End Try
 Mlabel: Return dtList
 
@@ -178,7 +178,7 @@ Mlabel: Return dtList
 
             Return dtList
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetListForPayment", gModuleName))
+            Throw (LANVOVEXError(ex, "GetListForPayment", gModuleName))
         End Try
     End Function
 
@@ -196,7 +196,7 @@ Mlabel: Return dtList
 
             Return dtList
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetVATPaymentSummary", gModuleName))
+            Throw (LANVOVEXError(ex, "GetVATPaymentSummary", gModuleName))
         End Try
     End Function
 End Class

@@ -31,7 +31,7 @@ Public Class dTrnWrittenOff
 
             Return OpenDataTable(strQuery, "TrnWrittenOff")
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetRecord", gModuleName))
+            Throw (LANVOVEXError(ex, "GetRecord", gModuleName))
         End Try
     End Function
 
@@ -40,7 +40,7 @@ Public Class dTrnWrittenOff
         Try
             Return UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw (VSTLError(ex, "InsertUpdateRecord", gModuleName))
+            Throw (LANVOVEXError(ex, "InsertUpdateRecord", gModuleName))
         End Try
     End Function
 
@@ -58,7 +58,7 @@ Public Class dTrnWrittenOff
             ExecuteQuery(strQuery)
             Return True
         Catch ex As Exception
-            Throw (VSTLError(ex, "DeleteTrans", gModuleName))
+            Throw (LANVOVEXError(ex, "DeleteTrans", gModuleName))
         End Try
     End Function
 
@@ -78,7 +78,7 @@ Public Class dTrnWrittenOff
             If IntAuto = 0 Then IntAuto = 1
             Return IntAuto
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetNextAutoID", gModuleName))
+            Throw (LANVOVEXError(ex, "GetNextAutoID", gModuleName))
         End Try
     End Function
     ''' <summary>
@@ -122,7 +122,7 @@ Public Class dTrnWrittenOff
             End If
             dt = OpenDataTable(strQuery, "TrnWrittenOff")
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetListForAutho", gModuleName))
+            Throw (LANVOVEXError(ex, "GetListForAutho", gModuleName))
         End Try
 Mlabel: Return dt
     End Function
@@ -140,7 +140,7 @@ Mlabel: Return dt
                                  "and " & GetIsNullForSQL() & "(EntryType,0)=1 "
             Return OpenDataTable(strQuery, "TrnWrittenOff")
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetListForWrittenBack", gModuleName))
+            Throw (LANVOVEXError(ex, "GetListForWrittenBack", gModuleName))
         End Try
     End Function
 
@@ -160,7 +160,7 @@ Mlabel: Return dt
             ExecuteQuery(sSQL)
             SaveLoanRepaySchHistory = True
         Catch ex As Exception
-            Throw (VSTLError(ex, "SaveLoanRepaySchHistory", gModuleName))
+            Throw (LANVOVEXError(ex, "SaveLoanRepaySchHistory", gModuleName))
         End Try
     End Function
     ''' <summary>
@@ -222,7 +222,7 @@ Mlabel: Return dt
             ' and the message.
             pErrMsg = "Some Error Occured While Transferring To Loan Over Due History WrittenOff" & ex.Message
             TransferToLoanOverDueHistoryWrittenOff = False
-            Throw (VSTLError(ex, "TransferToLoanOverDueHistoryWrittenOff", gModuleName))
+            Throw (LANVOVEXError(ex, "TransferToLoanOverDueHistoryWrittenOff", gModuleName))
         Finally
             sb = Nothing
         End Try
@@ -238,7 +238,7 @@ Mlabel: Return dt
             ExecuteQuery(sSQL)
             UpdateInd7ForWrittenOff = True
         Catch ex As Exception
-            Throw (VSTLError(ex, "UpdateInd7ForWrittenOff", gModuleName))
+            Throw (LANVOVEXError(ex, "UpdateInd7ForWrittenOff", gModuleName))
         End Try
     End Function
     Public Function CheckUnAuthoEntryExists(ByVal pAcNo As Long) As Boolean
@@ -256,7 +256,7 @@ Mlabel: Return dt
                 Return True
             End If
         Catch ex As Exception
-            Throw (VSTLError(ex, "CheckUnAuthoEntryExists", gModuleName))
+            Throw (LANVOVEXError(ex, "CheckUnAuthoEntryExists", gModuleName))
         End Try
     End Function
     Public Function MarkWrittenOffRejected(ByVal pAutoNo As Long) As Boolean
@@ -266,7 +266,7 @@ Mlabel: Return dt
             ExecuteQuery(strQuery)
             MarkWrittenOffRejected = True
         Catch ex As Exception
-            Throw (VSTLError(ex, "MarkWrittenOffRejected", gModuleName))
+            Throw (LANVOVEXError(ex, "MarkWrittenOffRejected", gModuleName))
         End Try
     End Function
     Public Function GetListForWrittenBackByCustNo(ByVal pCustNo As Integer) As DataTable
@@ -280,7 +280,7 @@ Mlabel: Return dt
                                  " and " & GetIsNullForSQL() & "(t.status,0)=0 and " & GetIsNullForSQL() & "(EntryType,0)=1 "
             Return OpenDataTable(strQuery, "TrnWrittenOff")
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetListForWrittenBackByCustNo", gModuleName))
+            Throw (LANVOVEXError(ex, "GetListForWrittenBackByCustNo", gModuleName))
         End Try
     End Function
 

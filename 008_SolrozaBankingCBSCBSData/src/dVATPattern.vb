@@ -21,7 +21,7 @@ Public Class dVATPattern
             Return OpenDataTable(sSQL, TableName, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
 
     End Function
@@ -42,7 +42,7 @@ Public Class dVATPattern
             Return UpdateDataTable(rs, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     Public Function GetList() As DataTable
@@ -54,7 +54,7 @@ Public Class dVATPattern
             sSQL = " Select " & dbHelper.GetFieldNames(TableName) & " from VATPattern where (" & GetIsNullForSQL() & "(status,0) <> 9 or status  is null) "
             Return OpenDataTable(sSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
     Public Function GetListForPatternNo(ByVal pPatternNo As String) As DataTable
@@ -67,7 +67,7 @@ Public Class dVATPattern
             sSQL = " Select " & dbHelper.GetFieldNames(TableName) & " from VATPattern where " & GetIsNullForSQL() & "(status,0) <> 9 and UPPER(PatternNo) = '" & pPatternNo.ToUpper().Replace("'", "''") & "' "
             Return OpenDataTable(sSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForPatternNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetListForPatternNo", gModuleName, True)
         End Try
     End Function
     Public Function GetRecordByConditional(ByVal strPatternNo As String, ByVal vEffectiveFrom As Object) As DataTable
@@ -79,7 +79,7 @@ Public Class dVATPattern
             sSQL = "select " & dbHelper.GetFieldNames("Vatpattern") & "  from  Vatpattern where UPPER(PatternNo) = '" & strPatternNo.ToUpper().Replace("'", "''") & "' and EffectiveTo >'" & GetDateStringForSQL(CDate(vEffectiveFrom), False) & "'"
             Return OpenDataTable(sSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByConditional", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByConditional", gModuleName, True)
         End Try
     End Function
     Public Function GetRecordByConditionalTaxPattern(ByVal strPatternNo As String, ByVal vEffectiveFrom As Object) As DataTable
@@ -89,7 +89,7 @@ Public Class dVATPattern
             sSQL = "select * from  VATTaxPattern where UPPER(PatternNo) = '" & strPatternNo.ToUpper().Replace("'", "''") & "'  and EffectiveTo >'" & GetDateStringForSQL(CDate(vEffectiveFrom), False) & "'"
             Return OpenDataTable(sSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByConditional", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByConditional", gModuleName, True)
         End Try
     End Function
     Public Function GetValidPatternList(ByVal vrWorkingDate As Object) As DataTable
@@ -99,7 +99,7 @@ Public Class dVATPattern
             sSQL = "select distinct(PatternNo),PatternDesc from VATTaxPattern  where EffectiveTo>='" & GetDateStringForSQL(CDate(vrWorkingDate), False) & "'"
             Return OpenDataTable(sSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetValidPatternList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetValidPatternList", gModuleName, True)
         End Try
     End Function
 
@@ -110,7 +110,7 @@ Public Class dVATPattern
             sSQL = " Select " & dbHelper.GetFieldNames(TableName) & " from VATPattern where UPPER(PatternNo) = '" & pPatternNo.ToUpper().Replace("'", "''") & "'  and (" & GetIsNullForSQL() & "(status,0) <> 9 or status is null) "
             Return OpenDataTable(sSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRsByPatternNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRsByPatternNo", gModuleName, True)
         End Try
     End Function
 

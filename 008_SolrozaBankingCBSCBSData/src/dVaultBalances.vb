@@ -15,7 +15,7 @@ Public Class dVaultBalances
             strSQL = String.Format("SELECT " & dbHelper.GetFieldNames(TableName) & " FROM {0} WHERE VaultCode={1}", TableName, pVaultCode)
             dt = OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
 
         Return dt
@@ -29,7 +29,7 @@ Public Class dVaultBalances
             bResult = UpdateDataTable(dt, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
 
         Return bResult

@@ -21,7 +21,7 @@ Public Class dVaultMaster : Inherits DataCommon
             vSql = String.Format("SELECT " & dbHelper.GetFieldNames(TableName) & " FROM {0} WHERE Code={1} AND " & GetIsNullForSQL() & "(Status,0) <> 9 ", TableName, pCode)
             vTable = OpenDataTable(vSql, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
         Return vTable
     End Function
@@ -46,7 +46,7 @@ Public Class dVaultMaster : Inherits DataCommon
             ' table shows the new keys afterwards.
             vRetVal = UpdateDataTable(dt)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
         Return vRetVal
     End Function
@@ -59,7 +59,7 @@ Public Class dVaultMaster : Inherits DataCommon
             vSql = String.Format("SELECT Code,AlphaCode,Description,case ORGDR when 1 then 'Y' else 'N' end ORGDR,case ORGCR when 1 then 'Y' else 'N' end ORGCR,case RESPDR when 1 then 'Y' else 'N' end RESPDR,case RESPCR when 1 then 'Y' else 'N' end RESPCR,InstrumentType,Status,EntryDate,EntryOpr,EntryNode,case InstrumentType when 1 then 'DD'  when 2 then 'MT'  when 3 then 'TT'  when 4 then 'HO'  when 5 then 'BC' when 6 then 'BILLS' end InstrumentTypeDesc FROM {0} WHERE " + GetIsNullForSQL() + "(Status,0) <> 9 ORDER BY Code", TableName)
             vTable = OpenDataTable(vSql, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
         Return vTable
     End Function
@@ -73,7 +73,7 @@ Public Class dVaultMaster : Inherits DataCommon
             ExecuteQuery(pSQL)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteRecord", gModuleName)
+            Throw LANVOVEXError(ex, "DeleteRecord", gModuleName)
         End Try
     End Function
 
@@ -87,7 +87,7 @@ Public Class dVaultMaster : Inherits DataCommon
                     pCurrencyCode.ToUpper.Replace("'", "''"))
             vTable = OpenDataTable(vSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForVaultTransfer", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForVaultTransfer", gModuleName)
         End Try
         Return vTable
     End Function
@@ -102,7 +102,7 @@ Public Class dVaultMaster : Inherits DataCommon
                                                pCurrencyCode.ToUpper.Replace("'", "''"), pBranchCode)
             vTable = OpenDataTable(vSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForHCReceviePayment", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForHCReceviePayment", gModuleName)
         End Try
         Return vTable
     End Function
@@ -127,7 +127,7 @@ Public Class dVaultMaster : Inherits DataCommon
             "   and v.VaultBaseType = " & VaultBaseType & " and v.BranchCode = " & BranchCode & "  "
             vTable = OpenDataTable(vSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListDescr", gModuleName)
+            Throw LANVOVEXError(ex, "GetListDescr", gModuleName)
         End Try
         Return vTable
     End Function
@@ -140,7 +140,7 @@ Public Class dVaultMaster : Inherits DataCommon
                                                TableName)
             vTable = OpenDataTable(vSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetGlAcno", gModuleName)
+            Throw LANVOVEXError(ex, "GetGlAcno", gModuleName)
         End Try
         Return vTable
     End Function
@@ -159,7 +159,7 @@ Public Class dVaultMaster : Inherits DataCommon
             vSQL &= " ) v GROUP BY v.CurrencyCode ORDER BY v.CurrencyCode "
             vTable = OpenDataTable(vSQL, "Vault Balances")
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCurrWiseVaultBalances", gModuleName)
+            Throw LANVOVEXError(ex, "GetCurrWiseVaultBalances", gModuleName)
         End Try
         Return vTable
     End Function
@@ -173,7 +173,7 @@ Public Class dVaultMaster : Inherits DataCommon
             vSQL &= " ) v GROUP BY v.CurrencyCode ORDER BY v.CurrencyCode "
             vTable = OpenDataTable(vSQL, "Vault Balances")
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCurrWiseVaultBalances", gModuleName)
+            Throw LANVOVEXError(ex, "GetCurrWiseVaultBalances", gModuleName)
         End Try
         Return vTable
     End Function
@@ -189,7 +189,7 @@ Public Class dVaultMaster : Inherits DataCommon
             vSQL &= " ) v GROUP BY v.VaultBaseType ORDER BY v.VaultBaseType "
             vTable = OpenDataTable(vSQL, "Vault Balances")
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBaseTypeWiseVaultBalances", gModuleName)
+            Throw LANVOVEXError(ex, "GetBaseTypeWiseVaultBalances", gModuleName)
         End Try
         Return vTable
     End Function
@@ -202,7 +202,7 @@ Public Class dVaultMaster : Inherits DataCommon
             vSQL &= " ) v GROUP BY v.VaultBaseType ORDER BY v.VaultBaseType "
             vTable = OpenDataTable(vSQL, "Vault Balances")
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBaseTypeWiseVaultBalances", gModuleName)
+            Throw LANVOVEXError(ex, "GetBaseTypeWiseVaultBalances", gModuleName)
         End Try
         Return vTable
     End Function
@@ -220,7 +220,7 @@ Public Class dVaultMaster : Inherits DataCommon
             vSQL &= " ORDER BY a.BranchCode,a.VaultType "
             vTable = OpenDataTable(vSQL, "Vault Balances")
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBaseTypeAndCurrWiseVaultBalances", gModuleName)
+            Throw LANVOVEXError(ex, "GetBaseTypeAndCurrWiseVaultBalances", gModuleName)
         End Try
         Return vTable
     End Function
@@ -236,7 +236,7 @@ Public Class dVaultMaster : Inherits DataCommon
             vSQL &= " ORDER BY a.BranchCode,a.VaultType "
             vTable = OpenDataTable(vSQL, "Vault Balances")
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBaseTypeAndCurrWiseVaultBalances", gModuleName)
+            Throw LANVOVEXError(ex, "GetBaseTypeAndCurrWiseVaultBalances", gModuleName)
         End Try
         Return vTable
     End Function
@@ -254,7 +254,7 @@ Public Class dVaultMaster : Inherits DataCommon
             vSQL &= " ORDER BY a.CurrencyCode,a.VaultBaseType,a.BranchCode,a.VaultType "
             vTable = OpenDataTable(vSQL, "VaultBalances")
         Catch ex As Exception
-            Throw VSTLError(ex, "GetHOVaultBalancesView", gModuleName)
+            Throw LANVOVEXError(ex, "GetHOVaultBalancesView", gModuleName)
         End Try
         Return vTable
     End Function
@@ -272,7 +272,7 @@ Public Class dVaultMaster : Inherits DataCommon
             vSQL &= " ORDER BY a.CurrencyCode,a.VaultBaseType,a.VaultType "
             vTable = OpenDataTable(vSQL, "VaultBalances")
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBranchVaultBalancesView", gModuleName)
+            Throw LANVOVEXError(ex, "GetBranchVaultBalancesView", gModuleName)
         End Try
         Return vTable
     End Function
@@ -286,7 +286,7 @@ Public Class dVaultMaster : Inherits DataCommon
             & pBranchCode & " AND UPPER(a.CurrencyCode)='" & pCurrencyCode.ToUpper.Replace("'", "''") & "' AND " & GetIsNullForSQL() & "(a.Status,0) <> 9 AND a.GLAcNo=c.AcNo ORDER BY a.Code "
             vTable = OpenDataTable(vSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
         Return vTable
     End Function
@@ -317,7 +317,7 @@ Public Class dVaultMaster : Inherits DataCommon
             vSQL &= " AND " & GetIsNullForSQL() & "(a.Status,0) <> 9 AND a.GLAcNo=c.AcNo ORDER BY a.Code "
             vTable = OpenDataTable(vSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetVaultOprList", gModuleName)
+            Throw LANVOVEXError(ex, "GetVaultOprList", gModuleName)
         End Try
         Return vTable
     End Function
@@ -332,7 +332,7 @@ Public Class dVaultMaster : Inherits DataCommon
                    pBranchCode & " AND " & GetIsNullForSQL() & "(a.Status,0) <> 9 AND a.GLAcNo=c.AcNo ORDER BY a.Code "
             vTable = OpenDataTable(vSQL, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetVaultOprAuthorisation", gModuleName)
+            Throw LANVOVEXError(ex, "GetVaultOprAuthorisation", gModuleName)
         End Try
         Return vTable
     End Function
@@ -353,7 +353,7 @@ Public Class dVaultMaster : Inherits DataCommon
                     GetDateStringForSQL(OperationEntryDate) & "'," & EntryOpr & "," & iSpr & ")")
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertIntoVaultOperation", gModuleName)
+            Throw LANVOVEXError(ex, "InsertIntoVaultOperation", gModuleName)
         End Try
     End Function
     Public Function GetVaultStatusForDayEnd(ByVal pBranchCode As Integer) As DataTable
@@ -372,7 +372,7 @@ Public Class dVaultMaster : Inherits DataCommon
             " and (a.status = 1 or (a.status=2 and " & GetIsNullForSQL() & "(a.authorised,0) <> 0))  ORDER BY a.Code "
             vTable = OpenDataTable(vsql, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetVaultStatusForDayEnd", gModuleName)
+            Throw LANVOVEXError(ex, "GetVaultStatusForDayEnd", gModuleName)
         End Try
         Return vTable
     End Function

@@ -14,7 +14,7 @@ Public Class dVendorMaster
             Return OpenDataTable(dbHelper.GetSelectQuery(TableName) & " where Code = " & pCode, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
@@ -36,7 +36,7 @@ Public Class dVendorMaster
             InsertUpdateRecord = UpdateDataTable(rs)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 End Class

@@ -26,7 +26,7 @@ Public Class dVoucherRePrintHistory
             pSQL = String.Format("SELECT " & dbHelper.GetFieldNames(TableName) & " FROM {0} WHERE Auto={1} ", TableName, pAuto)
             pDT = OpenDataTable(pSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
 
         Return pDT
@@ -59,7 +59,7 @@ Public Class dVoucherRePrintHistory
             lblnRetunVal = UpdateDataTable(dt, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
         Return lblnRetunVal
     End Function
@@ -72,7 +72,7 @@ Public Class dVoucherRePrintHistory
             pSQL = String.Format("SELECT " & dbHelper.GetFieldNames(TableName) & " FROM {0} ", TableName)
             pDT = OpenDataTable(pSQL, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
 
         Return pDT
@@ -90,7 +90,7 @@ Public Class dVoucherRePrintHistory
             Return Val(pDt.Rows(0).Item("Auto"))
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetAutoNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAutoNo", gModuleName, True)
         End Try
     End Function
 
@@ -113,7 +113,7 @@ Public Class dVoucherRePrintHistory
             pSQL = String.Format("SELECT " & dbHelper.GetFieldNames(TableName1) & " FROM {0} WHERE AutoNo={1} ", TableName1, pAuto)
             Return OpenDataTable(pSQL, TableName1, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordPrintLog", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordPrintLog", gModuleName, True)
         End Try
     End Function
 
@@ -147,7 +147,7 @@ Public Class dVoucherRePrintHistory
             lblnRetunVal = UpdateDataTable(dt, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "AddRecordToPrintLog", gModuleName, True)
+            Throw LANVOVEXError(ex, "AddRecordToPrintLog", gModuleName, True)
         End Try
         Return lblnRetunVal
     End Function

@@ -20,7 +20,7 @@ Public Class dWesternUnionTrn
             pSql = "Select " & dbHelper.GetFieldNames(TableName) & "  from WesternUnionTrn where Auto=" & pCode
             Return OpenDataTable(pSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -30,7 +30,7 @@ Public Class dWesternUnionTrn
         Try
             Return UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     Public Function GetList() As DataTable
@@ -42,7 +42,7 @@ Public Class dWesternUnionTrn
             pSql = "SELECT " & dbHelper.GetFieldNames(TableName) & " FROM  WesternUnionTrn where " & GetIsNullForSQL() & "(status,0)<>9"
             Return OpenDataTable(pSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
     Public Function GetAutoNo() As Integer
@@ -60,7 +60,7 @@ Public Class dWesternUnionTrn
                 GetAutoNo = dt.Rows(0).Item(0)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAutoNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetAutoNo", gModuleName, True)
         End Try
     End Function
 
@@ -81,7 +81,7 @@ Public Class dWesternUnionTrn
                 Return dt.Rows(0).Item(0)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByDailyAutoNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecordByDailyAutoNo", gModuleName, True)
         End Try
     End Function
     Public Function GetListWestrnWith(ByVal pBranchCode As Integer, ByVal pAcno As Double, ByVal pAmount As Integer) As DataTable
@@ -92,7 +92,7 @@ Public Class dWesternUnionTrn
             pSQL = " select   distinct w.auto ,w.TrnDate,w.branchcode,w.acno ,w.Particulars,  w.RefDailyAuto, w.RefCashierAuto, w.RemmiterName, w.BenfName,a.CurrencyCode  from  westernUniontrn W,Accounts a,BranchMaster b  where(w.acno = a.acno And w.branchCode = " & pBranchCode & " And w.acno = " & pAcno & ") and w.Amount = " & pAmount & " and (w.status is null or w.status=0) "
             Return OpenDataTable(pSQL, "dWesternUnionTrn", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDayEndListForCancelSQUAREOFF", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetDayEndListForCancelSQUAREOFF", gModuleName, True)
         End Try
 
     End Function
@@ -103,7 +103,7 @@ Public Class dWesternUnionTrn
             pSQL = "select " + dbHelper.GetFieldNames(TableName) + " * from WesternUnionTrn  where UPPER(MCTNNo) = '" & pMCTN.ToUpper.Replace("'", "''") & "'"
             Return OpenDataTable(pSQL, "dWesternUnionTrn", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDayEndListForCancelSQUAREOFF", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetDayEndListForCancelSQUAREOFF", gModuleName, True)
         End Try
     End Function
 

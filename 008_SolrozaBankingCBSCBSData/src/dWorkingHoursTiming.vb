@@ -23,7 +23,7 @@ Public Class dWorkingHoursTiming
 
             Return OpenDataTable(sQuery, "", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -49,7 +49,7 @@ Public Class dWorkingHoursTiming
             isAdded = UpdateDataTable(dt, True)
             Return isAdded
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -64,7 +64,7 @@ Public Class dWorkingHoursTiming
             ExecuteQuery(sQuery, True, 180)
             Return True
         Catch Excep As Exception
-            Throw VSTLError(Excep, "DeleteRecord", gModuleName, True)
+            Throw LANVOVEXError(Excep, "DeleteRecord", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -75,7 +75,7 @@ Public Class dWorkingHoursTiming
             Return GetNextAutoNo(TableName, "Code")
 
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetNextCode", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetNextCode", gModuleName, True)
         End Try
     End Function
 
@@ -88,7 +88,7 @@ Public Class dWorkingHoursTiming
             dt = OpenDataTable(sQuery, TableName, True)
 
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetList", gModuleName, True)
+            Throw LANVOVEXError(Excep, "GetList", gModuleName, True)
         End Try
         Return dt
     End Function

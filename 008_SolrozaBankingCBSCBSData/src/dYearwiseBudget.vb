@@ -32,7 +32,7 @@ Public Class dYearwiseBudget
                " where BYR.BranchCode=" & branchcode & " and  BYR.FinancialYear=" & financialyear & ""
             Return OpenDataTable(pSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 
@@ -48,7 +48,7 @@ Public Class dYearwiseBudget
 
             Return OpenDataTable(pSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecIns", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecIns", gModuleName, True)
         End Try
     End Function
 
@@ -61,7 +61,7 @@ Public Class dYearwiseBudget
         Try
             Return UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -78,7 +78,7 @@ Public Class dYearwiseBudget
             End If
             Return OpenDataTable(pSql, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 

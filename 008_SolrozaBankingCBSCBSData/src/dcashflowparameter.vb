@@ -26,7 +26,7 @@ Public Class dcashflowparameter
             Return OpenDataTable(qurstring, TableName)
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetRecord", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
 
     End Function
@@ -47,7 +47,7 @@ Public Class dcashflowparameter
             Return UpdateDataTable(rs)
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
 
     End Function
@@ -63,7 +63,7 @@ Public Class dcashflowparameter
             Return OpenDataTable(qurstring, TableName)
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetListUser", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetListUser", gModuleName)
         End Try
 
     End Function

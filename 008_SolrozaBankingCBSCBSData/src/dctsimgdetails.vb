@@ -14,7 +14,7 @@ Public Class dctsimgdetails
             Dim strSql As String = dbHelper.GetSelectQuery(TableName) & " where Auto= " & pAutoNo
             Return MyBase.OpenDataTable(strSql, TableName, True)
         Catch vError As Exception
-            Throw basGen.VSTLError(vError, "GetRecordByAuto", gModuleName, True)
+            Throw basGen.LANVOVEXError(vError, "GetRecordByAuto", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -33,7 +33,7 @@ Public Class dctsimgdetails
             Next
             Return MyBase.UpdateDataTable(dt, True)
         Catch vError As Exception
-            Throw basGen.VSTLError(vError, "InsertUpdateRecord", gModuleName, True)
+            Throw basGen.LANVOVEXError(vError, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -45,7 +45,7 @@ Public Class dctsimgdetails
             Dim strSql As String = dbHelper.GetSelectQuery(TableName) & " where MasterId= " & ctsAuto
             Return MyBase.OpenDataTable(strSql, TableName, True)
         Catch vError As Exception
-            Throw basGen.VSTLError(vError, "GetCTSImgRecord", gModuleName, True)
+            Throw basGen.LANVOVEXError(vError, "GetCTSImgRecord", gModuleName, True)
         End Try
     End Function
 #End Region

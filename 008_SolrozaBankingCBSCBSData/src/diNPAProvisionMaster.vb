@@ -35,7 +35,7 @@ Public Class diNPAProvisionMaster
 
             GetRecord = OpenDataTable(sSelectQuery, "iNPAProvisionMaster", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -48,7 +48,7 @@ Public Class diNPAProvisionMaster
             End If
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -113,7 +113,7 @@ Public Class diNPAProvisionMaster
             GetReverseInt_PrinProvAmt = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetReverseInt_PrinProvAmt", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetReverseInt_PrinProvAmt", gModuleName, True)
         Finally
             tdTempNPA = Nothing
         End Try
@@ -162,7 +162,7 @@ Public Class diNPAProvisionMaster
             UpdateReverseAmtWhenCredit = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateReverseAmtWhenCredit", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateReverseAmtWhenCredit", gModuleName, True)
         End Try
     End Function
 
@@ -201,7 +201,7 @@ Public Class diNPAProvisionMaster
             UpdateStatusWhenReversed = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateStatusWhenReversed", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateStatusWhenReversed", gModuleName, True)
         End Try
     End Function
 End Class

@@ -24,7 +24,7 @@ Public Class diNPAReason
 
             GetRecord = OpenDataTable(sSelectQuery, "iNPAReason", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -36,7 +36,7 @@ Public Class diNPAReason
             End If
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -49,7 +49,7 @@ Public Class diNPAReason
             sSelectQuery = dbHelper.GetSelectQuery("iNPAReason")
             GetList = OpenDataTable(sSelectQuery, "iNPAReason", True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 

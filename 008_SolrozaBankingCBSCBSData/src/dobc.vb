@@ -60,7 +60,7 @@ Public Class dobc
             GetRecord = rstRecSet
 
         Catch oErr
-            Throw VSTLError(oErr, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(oErr, "GetRecord", gModuleName, True)
         End Try
 
     End Function
@@ -75,7 +75,7 @@ Public Class dobc
             InsertUpdateRecord = UpdateDataTable(rs, True)
 
         Catch oErr As Exception
-            Throw VSTLError(oErr, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(oErr, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 
@@ -131,7 +131,7 @@ Public Class dobc
             rstRecSet = OpenDataTable(sSelQuery, TableName, True)
             GetList = rstRecSet
         Catch oErr
-            Throw VSTLError(oErr, "GetList", gModuleName, True)
+            Throw LANVOVEXError(oErr, "GetList", gModuleName, True)
         End Try
     End Function
     Public Function fFetchQueryDetails(ByVal pAcno As Double, ByVal pStartDate As Object, ByVal pEndDate As Object) As DataTable
@@ -183,7 +183,7 @@ Public Class dobc
             fFetchQueryDetails = rstRecSet
 
         Catch oErr
-            Throw VSTLError(oErr, "fFetchQueryDetails", gModuleName, True)
+            Throw LANVOVEXError(oErr, "fFetchQueryDetails", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -218,7 +218,7 @@ Public Class dobc
             End If
 
         Catch oErr As Exception
-            Throw VSTLError(oErr, "GetUnAuthoList", gModuleName, True)
+            Throw LANVOVEXError(oErr, "GetUnAuthoList", gModuleName, True)
         Finally
             rstRecSet = Nothing
         End Try
@@ -305,7 +305,7 @@ Public Class dobc
             End If
 
         Catch oErr
-            Throw VSTLError(oErr, "MarkDespatch", gModuleName, True)
+            Throw LANVOVEXError(oErr, "MarkDespatch", gModuleName, True)
         End Try
     End Function
     Function InsRecInHistory(ByVal pBranchCode As Integer, ByVal pBillsType As Short, ByVal OBCNumber As Integer, ByVal pYear As Integer) As Boolean
@@ -332,7 +332,7 @@ Public Class dobc
 
             InsRecInHistory = True
         Catch oErr
-            Throw VSTLError(oErr, "InsRecInHistory", gModuleName, True)
+            Throw LANVOVEXError(oErr, "InsRecInHistory", gModuleName, True)
         End Try
     End Function
     Function RestoreFromHist(ByVal pBranchCode As Integer, ByVal pBillsType As Short, ByVal OBCNumber As Integer, ByVal pYear As Integer) As Boolean
@@ -353,7 +353,7 @@ Public Class dobc
                 RestoreFromHist = False
             End If
         Catch oErr
-            Throw VSTLError(oErr, "RestoreFromHist", gModuleName, True)
+            Throw LANVOVEXError(oErr, "RestoreFromHist", gModuleName, True)
         Finally
             If Not rstRecSet Is Nothing Then
                 rstRecSet.Clear()
@@ -384,7 +384,7 @@ Public Class dobc
 
             GetHistRec = OpenDataTable(sSelQuery, TableName, True)
         Catch oErr
-            Throw VSTLError(oErr, "GetHistRec", gModuleName, True)
+            Throw LANVOVEXError(oErr, "GetHistRec", gModuleName, True)
         Finally
             If Not rstRecSet Is Nothing Then
                 rstRecSet.Clear()
@@ -413,7 +413,7 @@ Public Class dobc
             GetRecOnBrChqNo = rstRecSet
 
         Catch oErr
-            Throw VSTLError(oErr, "GetRecOnBrChqNo", gModuleName, True)
+            Throw LANVOVEXError(oErr, "GetRecOnBrChqNo", gModuleName, True)
         End Try
     End Function
     Public Function getNxtYrIntData() As DataTable
@@ -429,7 +429,7 @@ Public Class dobc
 
             getNxtYrIntData = rstRecSet
         Catch oErr
-            Throw VSTLError(oErr, "getNxtYrIntData", gModuleName, True)
+            Throw LANVOVEXError(oErr, "getNxtYrIntData", gModuleName, True)
         End Try
     End Function
     Public Function InsertUpdateNxtYrInt(ByRef rs As DataTable) As Boolean
@@ -443,7 +443,7 @@ Public Class dobc
 
 
         Catch oErr As Exception
-            Throw VSTLError(oErr, "InsertUpdateNxtYrInt", gModuleName, True)
+            Throw LANVOVEXError(oErr, "InsertUpdateNxtYrInt", gModuleName, True)
         End Try
     End Function
 
@@ -554,7 +554,7 @@ Public Class dobc
 
             GetBillsDetails = rstRecSet
         Catch oErr As Exception
-            Throw VSTLError(oErr, "GetBillsDetails", gModuleName, True)
+            Throw LANVOVEXError(oErr, "GetBillsDetails", gModuleName, True)
         End Try
     End Function
 

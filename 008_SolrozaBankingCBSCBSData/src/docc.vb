@@ -5,7 +5,7 @@ Imports Microsoft.VisualBasic.Compatibility
 
 ''' <summary>
 ''' Data access for the OCC table: lookups, lists, despatch marking, due-date history, schedule
-''' numbers and instrument checks. Every failure is rewrapped by VSTLError with the method name.
+''' numbers and instrument checks. Every failure is rewrapped by LANVOVEXError with the method name.
 ''' </summary>
 Public Class docc
     Inherits DataCommon
@@ -65,7 +65,7 @@ Public Class docc
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
     End Function
 
@@ -128,7 +128,7 @@ Public Class docc
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
 
@@ -139,7 +139,7 @@ Public Class docc
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     Public Function fFetchQueryDetails(ByVal pAcno As Double, ByVal pStartDate As Object, ByVal pEndDate As Object) As DataTable
@@ -161,7 +161,7 @@ Public Class docc
                                     GetIsNullForSQL() & "(realiseamount,0) as  RealiseAmount"
 
                 ' pStartDate and pEndDate must convert with CDate; otherwise the exception is
-                ' rewrapped by VSTLError.
+                ' rewrapped by LANVOVEXError.
                 sSqlStr = sSqlStr & " from occ a , BillsControl c where a.Type = c.Code (+)  and a.acno=" & pAcno & " and a.occdate BETWEEN '" & _
                         GetDateStringForSQL(CDate(pStartDate), False) & "' and '" & GetDateStringForSQL(CDate(pEndDate), False) & "' and " & GetIsNullForSQL() & "(a.status,0) <> 8  Order by a.Type"
 
@@ -193,7 +193,7 @@ Public Class docc
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "fFetchQueryDetails", gModuleName, True)
+            Throw LANVOVEXError(ex, "fFetchQueryDetails", gModuleName, True)
         End Try
     End Function
     Public Function GetUnAuthoList(ByVal pListFor As Enums.EnumClass.AuthoIDEnum, ByVal pBranchId As Integer) As Integer
@@ -220,7 +220,7 @@ Public Class docc
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetUnAuthoList", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetUnAuthoList", gModuleName, True)
         Finally
             dt = Nothing
         End Try
@@ -316,7 +316,7 @@ Public Class docc
 
             Return OpenDataTable(sSqlStr, TableName, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkDespatch", gModuleName, True)
+            Throw LANVOVEXError(ex, "MarkDespatch", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -384,7 +384,7 @@ Public Class docc
             Return OpenDataTable(sSqlStr, TableName, True)
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetBatchForBr", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetBatchForBr", gModuleName, True)
         End Try
     End Function
     ''' <summary>
@@ -437,7 +437,7 @@ Public Class docc
             Return OpenDataTable(sSqlStr, TableName, True)
         Catch ex As Exception
 
-            Throw VSTLError(ex, "DistinctBrForDispatch", gModuleName, True)
+            Throw LANVOVEXError(ex, "DistinctBrForDispatch", gModuleName, True)
         End Try
     End Function
 
@@ -462,7 +462,7 @@ Public Class docc
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsRecInHistory", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsRecInHistory", gModuleName, True)
         End Try
     End Function
     'checks presense of rec in DueDate History
@@ -479,7 +479,7 @@ Public Class docc
             End If
         Catch ex As Exception
 
-            Throw VSTLError(ex, "RestoreFromHist", gModuleName, True)
+            Throw LANVOVEXError(ex, "RestoreFromHist", gModuleName, True)
         Finally
             If dt IsNot Nothing Then
                 dt.Clear()
@@ -507,7 +507,7 @@ Public Class docc
             End If
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetHistRec", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetHistRec", gModuleName, True)
         Finally
             ' Only the lookup table is disposed here; the table returned to the caller is a
             ' separate object.
@@ -535,7 +535,7 @@ Public Class docc
             Return OpenDataTable(sSqlStr, TableName, True)
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetRecOnBrChqNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetRecOnBrChqNo", gModuleName, True)
         End Try
     End Function
     ' gets blank rec set of Next YearBillInt table
@@ -550,7 +550,7 @@ Public Class docc
             Return OpenDataTable(sSqlStr, TableName, True)
         Catch ex As Exception
 
-            Throw VSTLError(ex, "getNxtYrIntData", gModuleName, True)
+            Throw LANVOVEXError(ex, "getNxtYrIntData", gModuleName, True)
         End Try
     End Function
     'insert update into table NextYeatInt
@@ -563,7 +563,7 @@ Public Class docc
             Return UpdateDataTable(rs, True)
         Catch ex As Exception
 
-            Throw VSTLError(ex, "InsertUpdateNxtYrInt", gModuleName, True)
+            Throw LANVOVEXError(ex, "InsertUpdateNxtYrInt", gModuleName, True)
         End Try
     End Function
     Public Function GetNewScheduleNo(ByVal Year As Integer) As Integer
@@ -582,7 +582,7 @@ Public Class docc
             Return CInt(Dt.Rows(0).Item("AutoNo")) + 1
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetNewScheduleNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "GetNewScheduleNo", gModuleName, True)
         End Try
     End Function
     Public Function UpdateOccSchdNo(ByVal Dt As DataTable) As Boolean
@@ -592,7 +592,7 @@ Public Class docc
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "UpdateOccSchdNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "UpdateOccSchdNo", gModuleName, True)
         End Try
     End Function
 
@@ -612,7 +612,7 @@ Public Class docc
             End If
         Catch ex As Exception
 
-            Throw VSTLError(ex, "DespatchPending", gModuleName, True)
+            Throw LANVOVEXError(ex, "DespatchPending", gModuleName, True)
         End Try
     End Function
     'AE108 (Check for the occ instrument no entry)
@@ -630,7 +630,7 @@ Public Class docc
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidInstrumentNo", gModuleName, True)
+            Throw LANVOVEXError(ex, "IsValidInstrumentNo", gModuleName, True)
         End Try
     End Function
 End Class

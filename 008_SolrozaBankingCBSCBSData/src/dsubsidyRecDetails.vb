@@ -18,7 +18,7 @@ Public Class dsubsidyRecDetails
             dtFrmRecord = OpenDataTable(myQuery, TableName)
             GetRecord = dtFrmRecord
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetRecord", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
@@ -26,7 +26,7 @@ Public Class dsubsidyRecDetails
             ' Rows are saved as given, with no auto number assigned here.
             InsertUpdateRecord = UpdateDataTable(rs)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     Public Function GetList() As DataTable
@@ -38,7 +38,7 @@ Public Class dsubsidyRecDetails
                     GetIsNullForSQL() & "(Authorised,0) = 1"
             GetList = OpenDataTable(myQuery, TableName)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetList", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 End Class

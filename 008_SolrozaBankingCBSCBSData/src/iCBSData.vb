@@ -22,7 +22,7 @@ Public Class dLoanRebatParameter
         Catch Ex As Exception
             ' Errors are wrapped with the method and module name before going up to the
             ' business layer.
-            Throw VSTLError(Ex, "GetPayorderAC", gModuleName) ' Raise Exception to business Layer
+            Throw LANVOVEXError(Ex, "GetPayorderAC", gModuleName) ' Raise Exception to business Layer
         End Try
     End Function
 
@@ -34,7 +34,7 @@ Public Class dLoanRebatParameter
             strSql = strSql & " where Code=" & acType
             GetList = OpenDataTable(strSql, TableName)
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetList", gModuleName) ' Raise Exception to business Layer
+            Throw LANVOVEXError(Ex, "GetList", gModuleName) ' Raise Exception to business Layer
         End Try
     End Function
 
@@ -43,7 +43,7 @@ Public Class dLoanRebatParameter
             ' Inserts, updates and deletes follow each row's RowState in the table passed in.
             Return UpdateDataTable(rs)
         Catch Ex As Exception
-            Throw VSTLError(Ex, "InsertUpdateRecord", gModuleName) ' Raise Exception to business Layer
+            Throw LANVOVEXError(Ex, "InsertUpdateRecord", gModuleName) ' Raise Exception to business Layer
         End Try
     End Function
     Public Function GetOnlyAccName(ByVal dblAcNo As Double) As String
@@ -60,7 +60,7 @@ Public Class dLoanRebatParameter
             End If
         Catch Ex As Exception
             rs = Nothing
-            Throw VSTLError(Ex, "GetOnlyAcName", gModuleName)
+            Throw LANVOVEXError(Ex, "GetOnlyAcName", gModuleName)
         End Try
     End Function
 End Class
@@ -91,7 +91,7 @@ Public Class dLoanReference
             GetRecord = OpenDataTable(csql, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)    ' Raise Exception to business Layer
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)    ' Raise Exception to business Layer
         End Try
     End Function
     Public Function GetRecordAcno(ByVal pAcno As Double) As DataTable
@@ -111,7 +111,7 @@ Public Class dLoanReference
             GetRecordAcno = OpenDataTable(csql, TableName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordAcno", gModuleName)    ' Raise Exception to business Layer
+            Throw LANVOVEXError(ex, "GetRecordAcno", gModuleName)    ' Raise Exception to business Layer
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef dt As System.Data.DataTable) As Boolean
@@ -146,7 +146,7 @@ Public Class dLoanReference
             InsertUpdateRecord = UpdateDataTable(dt)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)    ' Raise Exception to business Layer
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)    ' Raise Exception to business Layer
         End Try
     End Function
 
@@ -169,7 +169,7 @@ Public Class dLoanReference
             Dim csql As String = "SELECT " & GetFieldNames(TableName) & " FROM LOANREFERENCE WHERE  Acno = " & AcnoID & "  and " & GetIsNullForSQL() & "(Status,0) <> 9 Order by Auto "
             GetList = OpenDataTable(csql, TableName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)    ' Raise Exception to business Layer
+            Throw LANVOVEXError(ex, "GetList", gModuleName)    ' Raise Exception to business Layer
         End Try
     End Function
 
@@ -190,7 +190,7 @@ Public Class dLoanReference
             ExecuteQuery(csql)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveContents", gModuleName) ' Raise Exception to business Layer
+            Throw LANVOVEXError(ex, "RemoveContents", gModuleName) ' Raise Exception to business Layer
         End Try
     End Function
 
@@ -210,7 +210,7 @@ Public Class dLoanReference
             ExecuteQuery(csql)
             DeleteRecord = True
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteRecord", gModuleName)    ' Raise Exception to business Layer
+            Throw LANVOVEXError(ex, "DeleteRecord", gModuleName)    ' Raise Exception to business Layer
         End Try
     End Function
     Function GetLoanPreCloserPara(ByVal acType As Integer, ByVal currencyCode As String, ByVal fromMonth As Integer) As DataTable
@@ -228,7 +228,7 @@ Public Class dLoanReference
             dtTable = OpenDataTable(strQ)
             Return dtTable
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLoanPreCloserPara", gModuleName)
+            Throw LANVOVEXError(ex, "GetLoanPreCloserPara", gModuleName)
         End Try
     End Function
     Function InsertUpdateLoanPreCloserPara(ByVal dt As DataTable) As Boolean
@@ -237,7 +237,7 @@ Public Class dLoanReference
             ' table holds them.
             Return UpdateDataTable(dt)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateLoanPreCloserPara", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateLoanPreCloserPara", gModuleName)
         End Try
     End Function
     Function DeleteLoanPreCloserPara(ByVal acType As Integer, ByVal currencyCode As String) As Boolean
@@ -249,7 +249,7 @@ Public Class dLoanReference
             strQ = strQ & acType & " and currencycode='" & Replace(currencyCode, "'", "''") & "' "
             Return ExecuteQuery(strQ)
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteLoanPreCloserPara", gModuleName)
+            Throw LANVOVEXError(ex, "DeleteLoanPreCloserPara", gModuleName)
         End Try
     End Function
 
