@@ -580,10 +580,10 @@ ExitPoint:
     ''' returns an empty string, without the prefix, when no row exists, when showsecondDate is
     ''' False, or for Excel reports.
     ''' </summary>
-    Protected Function GetRegionDateString(ByRef PassDate As DateTime, Optional ByRef showsecondDate As Boolean = True, Optional ByRef mByteReportType As Byte = ReportType.Html, Optional ByRef PreFixString As String = "", Optional ByRef CloseConnection As Boolean = True) As String
+    Protected Function GetRegionDateString(ByRef PassDate As DateTime, Optional ByRef showsecondDate As Boolean = True, Optional ByRef mByteReportType As Byte = EnumClass.ReportTypeEnum.Html, Optional ByRef PreFixString As String = "", Optional ByRef CloseConnection As Boolean = True) As String
         GetRegionDateString = PreFixString
         Dim RtnStr As Object
-        If showsecondDate = True And mByteReportType <> ReportType.Excel Then
+        If showsecondDate = True And mByteReportType <> EnumClass.ReportTypeEnum.Excel Then
             Dim strQuery As String
 
             strQuery = "select  regionDate from RegionDateMst where englishdate = '" & GetDateStringForSQL(PassDate, False) & "'"

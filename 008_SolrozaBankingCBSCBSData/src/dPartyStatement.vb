@@ -12,7 +12,7 @@ Imports Solroza.General
 ''' (the MsAccess DBType branches) or Oracle SQL and binds the results to Crystal layouts.
 ''' </summary>
 Public Class dPartyStatement
-    Inherits iCBSData.clsCommon
+    Inherits Solroza.Banking.CBS.CBSData.clsCommon
     Protected Const g_modName As String = "Solroza.Banking.CBS.CBSData.dPartyStatement"
     Private gStrRepHeader As String
     Public SqP As New clsSqlParser

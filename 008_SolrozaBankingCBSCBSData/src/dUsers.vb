@@ -5,7 +5,7 @@ Imports System.Globalization
 Imports System.Text
 
 Public Class dUsers
-    Inherits dbHelper.DataCommon
+    Inherits Solroza.Banking.CBS.CBSData.DataCommon
     Private Const gModuleName As String = "Solroza.Banking.CBS.CBSData.dUsers"
     Private Const TableName As String = "Users"
     Public Enum UserFetchOpt As Short
