@@ -43,11 +43,11 @@ Public Class TripleDES
         Return m_utf8.GetString(output)
     End Function
 
-    Function EncryptWithSWKey(ByVal [text] As String, ByVal pSoftware As oldFunctions.eSoftware) As String
+    Function EncryptWithSWKey(ByVal [text] As String, ByVal pSoftware As clsFunctions.eSoftware) As String
 
         ' Translate the text to a Byte array.
         Dim input() As Byte = m_utf8.GetBytes([text])
-        Dim oFunc As New oldFunctions
+        Dim oFunc As New clsFunctions
         Dim sKey As String
         Dim output() As Byte
 
@@ -67,14 +67,14 @@ Public Class TripleDES
 
     End Function
 
-    Function DecryptWithSWKey(ByVal [text] As String, ByVal pSoftware As oldFunctions.eSoftware) As String
+    Function DecryptWithSWKey(ByVal [text] As String, ByVal pSoftware As clsFunctions.eSoftware) As String
 
         Dim input() As Byte
         Dim sKey As String
         Dim output() As Byte
         ' Translate the encrypted text to a Byte array.
         input = System.Convert.FromBase64String([text])
-        Dim oFunc As New oldFunctions
+        Dim oFunc As New clsFunctions
 
         Try
             ' Pad the key to 24 characters and set up the TripleDES key.

@@ -5,7 +5,7 @@ Imports Microsoft.Win32
 Imports System.Windows.Forms
 Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 
-Public Class oldFunctions
+Partial Public Class clsFunctions
     Private Declare Sub GetCursorPos Lib "user32.dll" (ByRef lpPoint As POINTAPI)
 
     'This function excutes the Windows API "GetASyncKeyState" - if the function
@@ -509,7 +509,7 @@ SumErr:
         Return True
 LANVOVEXRegey:
     End Function
-    Private Function SoftwareKeyExists(ByVal pSoftwareID As oldFunctions.eSoftware) As Boolean
+    Private Function SoftwareKeyExists(ByVal pSoftwareID As clsFunctions.eSoftware) As Boolean
         Dim RegSoftKeyName As String
         On Error GoTo SftRegErr
         lngRootKey = &H80000002
@@ -522,7 +522,7 @@ LANVOVEXRegey:
         Return True
 SftRegErr:
     End Function
-    Public Function CreateReleaseCodeKey(ByVal pSoftwareID As oldFunctions.eSoftware, ByVal pReleaseCode As String) As Boolean
+    Public Function CreateReleaseCodeKey(ByVal pSoftwareID As clsFunctions.eSoftware, ByVal pReleaseCode As String) As Boolean
         Dim RegSoftKeyName As String
         On Error GoTo RelCodeErr
 
@@ -556,7 +556,7 @@ RelCodeErr:
         End Try
         Return RelCode
     End Function
-    Public Function CompareReleaseCode(ByVal pSoftwareID As oldFunctions.eSoftware, ByVal pValue As String, Optional ByVal pRelCode As String = "") As Boolean
+    Public Function CompareReleaseCode(ByVal pSoftwareID As clsFunctions.eSoftware, ByVal pValue As String, Optional ByVal pRelCode As String = "") As Boolean
         On Error GoTo RelCodeErr
         Dim SoftRelCode As String
         Dim GenRelCode As String

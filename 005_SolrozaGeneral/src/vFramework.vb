@@ -14,7 +14,7 @@ Public Class vFramework
         Dim lst_Varb() As String
         Dim lst_Sec() As String
         Dim lst_ThrdQry() As String
-        Dim oE As New oldFunctions
+        Dim oE As New clsFunctions
         Dim my_Cookie As String
         Dim my_3Decrypt As String
         Dim llp_i As Integer
@@ -22,7 +22,7 @@ Public Class vFramework
 
         Try
 
-            my_3Decrypt = oE.Decrypt3Des(pQryStringData, oldFunctions.eSoftware.swABB)
+            my_3Decrypt = oE.Decrypt3Des(pQryStringData, clsFunctions.eSoftware.swABB)
             lst_ThrdQry = Split(my_3Decrypt, "^")
 
             If my_3Decrypt.Trim = "" Then
@@ -54,7 +54,7 @@ Public Class vFramework
             End If
 
             If pCookieData.Trim <> "" Then
-                my_Cookie = oE.Decrypt3Des(pCookieData, oldFunctions.eSoftware.swABB)
+                my_Cookie = oE.Decrypt3Des(pCookieData, clsFunctions.eSoftware.swABB)
 
                 lst_Varb = Split(my_Cookie, "|")
 
@@ -79,7 +79,7 @@ Public Class vFramework
                 Next
             End If
 
-            pCookieData = oE.Encrypt3Des(prefix & IIf(prefix.Trim <> "", "|", "") & my_3Decrypt, oldFunctions.eSoftware.swABB)
+            pCookieData = oE.Encrypt3Des(prefix & IIf(prefix.Trim <> "", "|", "") & my_3Decrypt, clsFunctions.eSoftware.swABB)
 
             ValidateCookieData = lst_ThrdQry(0)
 

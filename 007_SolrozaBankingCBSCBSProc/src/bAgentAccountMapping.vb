@@ -148,7 +148,7 @@ Public Class bAgentAccountMapping
 	''' row already holds. rsMain must have a row 0.
 	''' </summary>
 	Private Sub FillRs()
-		Dim oldFunctions As Solroza.General.oldFunctions
+		Dim oldFunctions As Solroza.General.clsFunctions
 		Try
 			With rsMain
 

@@ -317,7 +317,7 @@ Public Class bFixedMaturityPara
 
     Private Sub FillProperties(ByVal Status1 As Long)
 
-        Dim pFuncs As New Solroza.General.oldFunctions
+        Dim pFuncs As New Solroza.General.clsFunctions
         Dim rsMain As DataTable
         Try
 

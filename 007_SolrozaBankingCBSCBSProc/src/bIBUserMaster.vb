@@ -1061,10 +1061,10 @@ Public Class bIBUserMaster
 
     Private Sub FillProperties()
         Const Procname As String = "FillProperties"
-        Dim objoldFunctions As Solroza.General.oldFunctions
+        Dim objoldFunctions As Solroza.General.clsFunctions
         Try
 
-            objoldFunctions = New Solroza.General.oldFunctions
+            objoldFunctions = New Solroza.General.clsFunctions
             With rsMain
                 AcNo = IIf(IsDBNull(.Rows(0).Item("AcNo")), "", .Rows(0).Item("AcNo"))
                 BranchCode = IIf(IsDBNull(.Rows(0).Item("BranchCode")), "", .Rows(0).Item("BranchCode"))
@@ -1220,9 +1220,9 @@ Public Class bIBUserMaster
 
     Private Sub FillRs()
         Const Procname As String = "FillRs"
-        Dim objoldFunctions As Solroza.General.oldFunctions
+        Dim objoldFunctions As Solroza.General.clsFunctions
         Try
-            objoldFunctions = New Solroza.General.oldFunctions
+            objoldFunctions = New Solroza.General.clsFunctions
             With rsMain
                 .Rows(0).Item("AcNo") = IIf(AcNo = "", DBNull.Value, AcNo)
                 .Rows(0).Item("BranchCode") = IIf(BranchCode = "", DBNull.Value, BranchCode)

@@ -82,7 +82,7 @@ Public Class bInterestCalFreqPara
 
     Private Sub FillProperties()
         Try
-            Dim obj As New Solroza.General.oldFunctions
+            Dim obj As New Solroza.General.clsFunctions
             With rsMain
                 ' Only the first returned row is read. Database nulls become empty strings.
                 Me.AcType = IIf(IsDBNull(.Rows(0).Item("Actype")), "", .Rows(0).Item("Actype"))

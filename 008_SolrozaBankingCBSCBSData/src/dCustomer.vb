@@ -906,7 +906,7 @@ Public Class dCustomer
         Dim lCode As Long
         Dim strPin As String
 
-        Dim objGenFuncs As Solroza.General.oldFunctions
+        Dim objGenFuncs As Solroza.General.clsFunctions
         Dim objIB As dIBUserMaster
         Try
             ' The previous value is read first so that the history entry can carry both old and
@@ -914,7 +914,7 @@ Public Class dCustomer
             lName = Me.ExecuteScalar("Select RATPassword from Customer where Code=" & pCustId, True)
             If IsDBNull(lName) Then lName = ""
 
-            objGenFuncs = New Solroza.General.oldFunctions()
+            objGenFuncs = New Solroza.General.clsFunctions()
             If pNewPIN = "" Then
                 ' Eight bytes from the cryptographic generator are read as an unsigned 64-bit
                 ' number and reduced modulo 10^12, giving 0 to 999,999,999,999. The PIN is the
@@ -931,7 +931,7 @@ Public Class dCustomer
 
             ' Only the encrypted form is stored. pNewPIN is taken as given, with no length or
             ' digit check here.
-            strPin = objGenFuncs.Encrypt3Des(strPin, Solroza.General.oldFunctions.eSoftware.CoreBanking)
+            strPin = objGenFuncs.Encrypt3Des(strPin, Solroza.General.clsFunctions.eSoftware.CoreBanking)
             Me.ExecuteQuery("UPDATE Customer SET RATPassword='" & strPin & "' WHERE Code = " & pCustId, True, 180)
             ' The comparison is between the stored text and the new encrypted text; when they are
             ' equal no history row is written.
@@ -1429,10 +1429,10 @@ Public Class dCustomer
             ' values. Both numbers are zero-padded to nine digits before encryption, e.g. 4521
             ' becomes "000004521". Otherwise the plain mapped fragment is used.
             If System.Configuration.ConfigurationManager.AppSettings("ENCRYPTED") & "" = "1" Then
-                Dim objOldfunctions As New Solroza.General.oldFunctions
+                Dim objOldfunctions As New Solroza.General.clsFunctions
                 Dim strOldCustNo, strNewCustNo As String
-                strOldCustNo = objOldfunctions.Encrypt3Des(mappedCustNo.PadLeft(9, "0"), Solroza.General.oldFunctions.eSoftware.CoreBanking)
-                strNewCustNo = objOldfunctions.Encrypt3Des(CStr(mainCustNo).PadLeft(9, "0"), Solroza.General.oldFunctions.eSoftware.CoreBanking)
+                strOldCustNo = objOldfunctions.Encrypt3Des(mappedCustNo.PadLeft(9, "0"), Solroza.General.clsFunctions.eSoftware.CoreBanking)
+                strNewCustNo = objOldfunctions.Encrypt3Des(CStr(mainCustNo).PadLeft(9, "0"), Solroza.General.clsFunctions.eSoftware.CoreBanking)
                 sQuery.Append("Update CustUpdateMapping Set Status=1 where OldCustNo = '" & (strOldCustNo) & "' and NewCustNo='" & strNewCustNo & "' ")
             Else
                 sQuery.Append("Update CustUpdateMapping Set Status=1 where OldCustNo " & sAcMapped & " and NewCustNo=" & mainCustNo)

@@ -74,7 +74,7 @@ Public Class dIBUserMaster
 
        Public Function GetRsSessionReject(ByVal pBranch As String, ByVal pAcType As String, ByVal pAcno As String, ByVal pGenMode As Integer) As DataTable
 
-           Dim StrSql As String = "", oClass As New Solroza.General.oldFunctions, i As Integer
+           Dim StrSql As String = "", oClass As New Solroza.General.clsFunctions, i As Integer
            Dim rsTemp As DataTable = New DataTable, cols(0) As DataColumn
            Try
                Try
@@ -97,8 +97,8 @@ Public Class dIBUserMaster
                        cols(0) = rsTemp.Columns(0)
                        rsTemp.PrimaryKey = cols
                        For i = 0 To rsTemp.Rows.Count - 1
-                           rsTemp.Rows(i).Item("UserId") = oClass.Decrypt3Des(rsTemp.Rows(i).Item("UserId"), Solroza.General.oldFunctions.eSoftware.iCBSSoftware)
-                           rsTemp.Rows(i).Item("UserName") = oClass.Decrypt3Des(rsTemp.Rows(i).Item("UserName"), Solroza.General.oldFunctions.eSoftware.iCBSSoftware)
+                           rsTemp.Rows(i).Item("UserId") = oClass.Decrypt3Des(rsTemp.Rows(i).Item("UserId"), Solroza.General.clsFunctions.eSoftware.iCBSSoftware)
+                           rsTemp.Rows(i).Item("UserName") = oClass.Decrypt3Des(rsTemp.Rows(i).Item("UserName"), Solroza.General.clsFunctions.eSoftware.iCBSSoftware)
                        Next
                        UpdateDataTable(rsTemp)
                        StrSql = "Select distinct B.Code as BranchCode, B.Name as BranchName, IBA.UserId, " & _

@@ -31,7 +31,7 @@ Public Class dMBUserMaster : Inherits DataCommon
     End Function
 
     Public Function GetRecordByCellAndPin(ByVal pCellNo As String, pCellNoLength As Short, ByVal pPin As String) As DataTable
-        Dim objSolroza As New Solroza.General.oldFunctions
+        Dim objSolroza As New Solroza.General.clsFunctions
         Dim sSQL As String
         Try
             ' A length of zero is treated as 25. Right keeps the last pCellNoLength characters of
@@ -45,7 +45,7 @@ Public Class dMBUserMaster : Inherits DataCommon
             ' customer's phone contains the same digits.
             sSQL = "Select " & dbHelper.GetFieldNames(TableName, "MB") & " from MBUserMaster MB, Customer C " & _
                    " where MB.CustID=C.Code and MB.PIN='" & _
-                   objSolroza.Encrypt3Des(pPin, Solroza.General.oldFunctions.eSoftware.Solroza_Banking_System) & "' " & _
+                   objSolroza.Encrypt3Des(pPin, Solroza.General.clsFunctions.eSoftware.Solroza_Banking_System) & "' " & _
                    " and C.CellPhone like '%" & SqlQuote(Right(pCellNo, CInt(pCellNoLength))) & "%'"
             Return OpenDataTable(sSQL, TableName, True)
         Catch ex As Exception

@@ -196,7 +196,7 @@ Public Class dStatementByEmail
         Dim rsr As DataRow
         Dim rs As DataTable
         Dim lQuery, OldPassword, NewPassword As String
-        Dim ofunc As Solroza.General.oldFunctions
+        Dim ofunc As Solroza.General.clsFunctions
         Dim lTrnId As Integer
         Dim lHstRec As New StringBuilder
         Try
@@ -214,8 +214,8 @@ Public Class dStatementByEmail
                 End If
             End If
             If blnForChangePwd Then
-                ofunc = New Solroza.General.oldFunctions
-                OldPassword = ofunc.Encrypt3Des(Trim(pOldPassword), Solroza.General.oldFunctions.eSoftware.VSTL)
+                ofunc = New Solroza.General.clsFunctions
+                OldPassword = ofunc.Encrypt3Des(Trim(pOldPassword), Solroza.General.clsFunctions.eSoftware.VSTL)
                 ' With no existing row there is nothing to check, so the password path can set
                 ' a first password without an old one.
                 If rs.Rows.Count > 0 Then
@@ -236,7 +236,7 @@ Public Class dStatementByEmail
                     ErrorStr = "Password can not be Blank"
                     Return False
                 End If
-                NewPassword = ofunc.Encrypt3Des(Trim(pNewPassword), Solroza.General.oldFunctions.eSoftware.VSTL)
+                NewPassword = ofunc.Encrypt3Des(Trim(pNewPassword), Solroza.General.clsFunctions.eSoftware.VSTL)
                 rsr = rs.NewRow
                 rs.Rows.Add(rsr)
                 If (DBType = DataBaseTypeEnum.Oracle) Then
@@ -260,8 +260,8 @@ Public Class dStatementByEmail
                         ErrorStr = "New Password can not be Blank"
                         Return False
                     End If
-                    ofunc = New Solroza.General.oldFunctions
-                    NewPassword = ofunc.Encrypt3Des(Trim(pNewPassword), Solroza.General.oldFunctions.eSoftware.VSTL)
+                    ofunc = New Solroza.General.clsFunctions
+                    NewPassword = ofunc.Encrypt3Des(Trim(pNewPassword), Solroza.General.clsFunctions.eSoftware.VSTL)
                 End If
                 rsr = rs.NewRow
                 rs.Rows.Add(rsr)
