@@ -459,13 +459,13 @@ Partial Public Class DataCommon
 
             objFun = New clsFunctions
             If pForexTreasuryCams = 1 Then
-                pDBConnFileName = pFilePath & "\" & "Forexdbconn.txt"
+                pDBConnFileName = pFilePath & "\" & "forexdbconn.txt"
             ElseIf pForexTreasuryCams = 3 Then
                 pDBConnFileName = pFilePath & "\" & "camsdbconn.txt"
             ElseIf pForexTreasuryCams = 4 Then
                 pDBConnFileName = pFilePath & "\" & "Insurancedbconn.txt"
             Else
-                pDBConnFileName = pFilePath & "\" & "Treasurydbconn.txt"
+                pDBConnFileName = pFilePath & "\" & "treasurydbconn.txt"
             End If
 
 
