@@ -19,7 +19,7 @@ Partial Public Class bUsers
     ''' </summary>
     Public Function Pass(ByVal BranchID As Integer, Optional ByVal AuthOption As EnumClass.AuthoIDEnum = 0) As Boolean
 
-        Dim History As New iCBSData.dChangeHistory
+        Dim History As New Solroza.Banking.CBS.CBSData.dChangeHistory
         Dim AuthorisedByOld As Integer
         Try
             Pass = False
@@ -41,7 +41,7 @@ Partial Public Class bUsers
                 ' cashier account uses this BatchId.
                 lBatchID = GetCorrectionBatchID()
                 Dim rstTemp As DataTable
-                Dim obj As New iCBSData.dChangeHistory()
+                Dim obj As New Solroza.Banking.CBS.CBSData.dChangeHistory()
                 rstTemp = obj.GetListForUserCorrection(CType(code, Short), BranchCode)
                 Dim lngCorrBatchId As Long = 0
                 If Not rstTemp Is Nothing Then
@@ -60,9 +60,9 @@ Partial Public Class bUsers
 
                     ''Marking the Cashier Account Entry inactive
                     Dim rsGen As New DataTable
-                    Dim dbCashier As New iCBSData.dCashierAccounts
+                    Dim dbCashier As New Solroza.Banking.CBS.CBSData.dCashierAccounts
                     ' This reads every cashier row for the user code.
-                    rsGen = CType(dbCashier, iCBSData.DataCommon).OpenDataTable("Select * From CashierAccounts where CashierID = " & code & " ", rsGen, "", True)
+                    rsGen = CType(dbCashier, Solroza.Banking.CBS.CBSData.DataCommon).OpenDataTable("Select * From CashierAccounts where CashierID = " & code & " ", rsGen, "", True)
 
                     If rsGen.Rows.Count >= 1 Then
 
@@ -76,7 +76,7 @@ Partial Public Class bUsers
                                 ' The Oracle and other branches differ only in the string
                                 ' concatenation operator (|| versus +). Change both statements
                                 ' together so the logged rows stay alike.
-                                If CType(dbCashier, iCBSData.DataCommon).DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
+                                If CType(dbCashier, Solroza.Banking.CBS.CBSData.DataCommon).DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                                     ' This insert reads the current TellerGLAcno from
                                     ' CashierAccounts, so it must run before the update below
                                     ' that sets it to NULL; otherwise the old account number
@@ -87,7 +87,7 @@ Partial Public Class bUsers
                                              "Supervisor, Authorised, FirstCode, SecondCode, Node) " & _
                                               "Select BranchCode, " & lBatchID & ", 1234 , 4 , tellerglacno, " & _
                                              "'User Old A/c No : ' || cast(tellerglacno as varchar(20)), NULL , 'New Value : ' , " & _
-                                             "0, 0, '" & CType(dbCashier, iCBSData.DataCommon).GetDateStringForSQL(CDate(ModificationDate), False) & "', EntryOpr as Operator, " & _
+                                             "0, 0, '" & CType(dbCashier, Solroza.Banking.CBS.CBSData.DataCommon).GetDateStringForSQL(CDate(ModificationDate), False) & "', EntryOpr as Operator, " & _
                                                AuthorisedByOld & " as Supervisor, 1 as Authorised, Auto as FirstCode, cashierid as SecondCode, Entrynode from cashieraccounts where Cashierid=" & code & "" & _
                                                            "")
                                 Else
@@ -97,7 +97,7 @@ Partial Public Class bUsers
                                      "Supervisor, Authorised, FirstCode, SecondCode, Node) " & _
                                      "Select BranchCode, " & lBatchID & ", 1234 , 4 , tellerglacno, " & _
                                      "'User Old A/c No : ' + cast(tellerglacno as varchar(20)), NULL , 'New Value : ' , " & _
-                                         "0, 0, '" & CType(dbCashier, iCBSData.DataCommon).GetDateStringForSQL(CDate(ModificationDate), False) & "', EntryOpr as Operator, " & _
+                                         "0, 0, '" & CType(dbCashier, Solroza.Banking.CBS.CBSData.DataCommon).GetDateStringForSQL(CDate(ModificationDate), False) & "', EntryOpr as Operator, " & _
                                            AuthorisedByOld & " as Supervisor, 1 as Authorised, Auto as FirstCode, cashierid as SecondCode, Entrynode from cashieraccounts where Cashierid=" & code & "" & _
                                                        "")
                                 End If
@@ -108,14 +108,14 @@ Partial Public Class bUsers
                             dbCashier.ExecuteQueryData("Update CashierAccounts set Status = 2 , TellerGLAcno = NULL where CashierID = " & code & "")
                         Else
                             If IsDate(ModificationDate) Then
-                                If CType(dbCashier, iCBSData.DataCommon).DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
+                                If CType(dbCashier, Solroza.Banking.CBS.CBSData.DataCommon).DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                                     dbCashier.ExecuteQueryData("insert into ChangeHistory " & _
                                              "(BranchCode, BatchId, TableCode, FieldCode, Oldvalue, OldDesc, " & _
                                              "newvalue, NewDesc, Acno, DepositNumber, Corrdate, Operator, " & _
                                              "Supervisor, Authorised, FirstCode, SecondCode, Node) " & _
                                               "Select BranchCode, " & lBatchID & ", 1234 , 4 , tellerglacno, " & _
                                              "'User Old A/c No : ' || cast(tellerglacno as varchar(20)), NULL , 'New Value : ' , " & _
-                                             "0, 0, '" & CType(dbCashier, iCBSData.DataCommon).GetDateStringForSQL(CDate(ModificationDate), False) & "', EntryOpr as Operator, " & _
+                                             "0, 0, '" & CType(dbCashier, Solroza.Banking.CBS.CBSData.DataCommon).GetDateStringForSQL(CDate(ModificationDate), False) & "', EntryOpr as Operator, " & _
                                                AuthorisedByOld & " as Supervisor, 1 as Authorised, Auto as FirstCode, cashierid as SecondCode, Entrynode from cashieraccounts where Cashierid=" & code & "" & _
                                                            "")
                                 Else
@@ -125,7 +125,7 @@ Partial Public Class bUsers
                                             "Supervisor, Authorised, FirstCode, SecondCode, Node) " & _
                                             "Select BranchCode, " & lBatchID & ", 1234 , 4 , tellerglacno, " & _
                                             "'User Old A/c No : ' + cast(tellerglacno as varchar(20)), NULL , 'New Value : ' , " & _
-                                            "0, 0, '" & CType(dbCashier, iCBSData.DataCommon).GetDateStringForSQL(CDate(ModificationDate), False) & "', EntryOpr as Operator, " & _
+                                            "0, 0, '" & CType(dbCashier, Solroza.Banking.CBS.CBSData.DataCommon).GetDateStringForSQL(CDate(ModificationDate), False) & "', EntryOpr as Operator, " & _
                                               AuthorisedByOld & " as Supervisor, 1 as Authorised, Auto as FirstCode, cashierid as SecondCode, Entrynode from cashieraccounts where Cashierid=" & code & "" & _
                                                           "")
                                 End If
@@ -144,7 +144,7 @@ Partial Public Class bUsers
             Exit Function
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "Pass", g_modName)
+            Throw basGen.LANVOVEXError(ex, "Pass", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -152,7 +152,7 @@ Partial Public Class bUsers
     ''' saves the record and sets the cashier account status to 9.
     ''' </summary>
     Public Function Reject(ByVal BranchID As Integer, Optional ByVal AuthOption As EnumClass.AuthoIDEnum = 0) As Boolean
-        Dim History As New iCBSData.dChangeHistory
+        Dim History As New Solroza.Banking.CBS.CBSData.dChangeHistory
         Dim AuthorisedByOld As Integer
         Try
             Reject = False
@@ -161,7 +161,7 @@ Partial Public Class bUsers
             blnReject = False
             If GetRecord(code) Then
                 Dim rstTemp As DataTable
-                Dim obj As New iCBSData.dChangeHistory()
+                Dim obj As New Solroza.Banking.CBS.CBSData.dChangeHistory()
                 rstTemp = obj.GetListForUserCorrection(CType(code, Short), BranchCode)
                 Dim lngCorrBatchId As Long = 0
                 If Not rstTemp Is Nothing Then
@@ -192,8 +192,8 @@ Partial Public Class bUsers
 
                     ''Marking the Cashier Account Entry inactive
                     Dim rsGen As New DataTable
-                    Dim dbCashier As New iCBSData.dCashierAccounts
-                    rsGen = CType(dbCashier, iCBSData.DataCommon).OpenDataTable("Select * From CashierAccounts where CashierID = " & code & " ", rsGen, "", True)
+                    Dim dbCashier As New Solroza.Banking.CBS.CBSData.dCashierAccounts
+                    rsGen = CType(dbCashier, Solroza.Banking.CBS.CBSData.DataCommon).OpenDataTable("Select * From CashierAccounts where CashierID = " & code & " ", rsGen, "", True)
 
                     ' Status 9 is set only when exactly one cashier row exists. Pass accepts
                     ' one or more rows.
@@ -210,7 +210,7 @@ Partial Public Class bUsers
             Exit Function
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "Reject", g_modName)
+            Throw basGen.LANVOVEXError(ex, "Reject", g_modName)
         End Try
     End Function
     Public Function GetBranchName(ByVal iBranchId As Integer) As String
@@ -227,7 +227,7 @@ Partial Public Class bUsers
 
             GetBranchName = strBranchName
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetBranchName", g_modName)
+            Throw basGen.LANVOVEXError(ex, "GetBranchName", g_modName)
         Finally
             oBank = Nothing
         End Try
@@ -334,7 +334,7 @@ Partial Public Class bUsers
     'Find a User by alpha
     '============================================================================================
     Public Function Find(ByVal UserAlpha As String) As Boolean
-        Dim db As New iCBSData.dUsers
+        Dim db As New Solroza.Banking.CBS.CBSData.dUsers
         Dim lCode As Integer
         Try
             ' Find returns True whenever the alpha matches. The matched record is then loaded
@@ -346,7 +346,7 @@ Partial Public Class bUsers
                 Find = False
             End If
         Catch e As Exception
-            Throw basGen.VSTLError(e, "Find", g_modName)
+            Throw basGen.LANVOVEXError(e, "Find", g_modName)
         End Try
     End Function
 
@@ -358,7 +358,7 @@ Partial Public Class bUsers
     '============================================================================================
     Public Function GetList(ByVal LstOrder As EnumClass.spOrder, ByVal blnInclDeletedUsers As Boolean, ByVal blnInclDisabledUsers As Boolean, Optional ByRef lgBranchId As Object = Nothing, Optional ByVal iCond As String = "") As DataTable
 
-        Dim db As New iCBSData.dUsers
+        Dim db As New Solroza.Banking.CBS.CBSData.dUsers
         Dim rsGen As New DataTable
         Try
             ' A missing branch is passed on as Nothing to the data layer's list.
@@ -369,7 +369,7 @@ Partial Public Class bUsers
             End If
             Return rsGen
         Catch e As Exception
-            Throw basGen.VSTLError(e, "GetList", g_modName)
+            Throw basGen.LANVOVEXError(e, "GetList", g_modName)
         Finally
             db = Nothing
         End Try
@@ -378,10 +378,10 @@ Partial Public Class bUsers
 #End Region
     Public Function GetListOfAllFields() As DataTable
         Try
-            Dim db As New iCBSData.dUsers
+            Dim db As New Solroza.Banking.CBS.CBSData.dUsers
             Return db.GetListOfAllFields("")
         Catch e As Exception
-            Throw basGen.VSTLError(e, "GetListOfAllFields", g_modName)
+            Throw basGen.LANVOVEXError(e, "GetListOfAllFields", g_modName)
         End Try
     End Function
 #Region "Function AllowRun..."
@@ -420,7 +420,7 @@ Partial Public Class bUsers
                         ' 1-based position. For example, with UserRights "1010", level 2 reads
                         ' "0" and is refused, while level 3 reads "1" and is allowed. A level
                         ' past the end gives "" and Val gives 0, so it is refused. A negative
-                        ' level makes Mid throw, and the error is rethrown through VSTLError.
+                        ' level makes Mid throw, and the error is rethrown through LANVOVEXError.
                         rights = Val(Mid(oOptionList.UserRights, pUserLevel, 1))
                         If rights = 0 Then
                             'User level disallows
@@ -447,7 +447,7 @@ Partial Public Class bUsers
                 End If
             End If
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "AllowRun", g_modName)
+            Throw basGen.LANVOVEXError(ex, "AllowRun", g_modName)
         End Try
     End Function
 
@@ -582,7 +582,7 @@ Partial Public Class bUsers
                 End If
             End If
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "IsFunctionValid", g_modName)
+            Throw basGen.LANVOVEXError(ex, "IsFunctionValid", g_modName)
         Finally
             Trml = Nothing
             Mdl = Nothing

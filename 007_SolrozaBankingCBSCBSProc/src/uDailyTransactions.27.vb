@@ -401,7 +401,7 @@ Partial Public Class uDailyTransactions
             End If
 
         Catch EX As Exception
-            Throw VSTLError(EX, "UpateTrnSplForOtherPay", g_modName)
+            Throw LANVOVEXError(EX, "UpateTrnSplForOtherPay", g_modName)
         Finally
             dbDelObj = Nothing
         End Try
