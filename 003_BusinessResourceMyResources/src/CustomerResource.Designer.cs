@@ -838,5 +838,11 @@ namespace BusinessResource.My.Resources {
                 return ResourceManager.GetString("CustMsg0132", resourceCulture);
             }
         }
+        
+        internal static string CustMsg0133 {
+            get {
+                return ResourceManager.GetString("CustMsg0133", resourceCulture);
+            }
+        }
     }
 }
