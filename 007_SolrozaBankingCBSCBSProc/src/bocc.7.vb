@@ -112,7 +112,7 @@ Partial Public Class bocc
                                                   chqdddate,
                                                   True, False, False, True, True, "", 0, Nothing, 0, False)
                      If Not fAcEntriesOnChqPurchase Then
-                        ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "msg1192") & bBillsCom.ErrorStr & "|"
+                        ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1192") & bBillsCom.ErrorStr & "|"
                      End If
                   End If
 
@@ -140,7 +140,7 @@ Partial Public Class bocc
                                                      chqdddate,
                                                      True, False, False, True, True, "", 0, Nothing, 0, False)
                      If Not fAcEntriesOnChqPurchase Then
-                        ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "msg1193") & bBillsCom.ErrorStr & "|"
+                        ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1193") & bBillsCom.ErrorStr & "|"
                      End If
                   End If
                   'If Postage is there 
@@ -166,7 +166,7 @@ Partial Public Class bocc
                                                      chqdddate,
                                                      True, False, False, True, True, "", 0, Nothing, 0, False)
                      If Not fAcEntriesOnChqPurchase Then
-                        ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "msg1194") & bBillsCom.ErrorStr & "|"
+                        ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1194") & bBillsCom.ErrorStr & "|"
                      End If
                   End If
 
@@ -193,7 +193,7 @@ Partial Public Class bocc
                                                      chqdddate,
                                                      True, False, False, True, True, "", 0, Nothing, 0, False)
                      If Not fAcEntriesOnChqPurchase Then
-                        ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "msg1195") & bBillsCom.ErrorStr & "|"
+                        ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1195") & bBillsCom.ErrorStr & "|"
                      End If
                   End If
                End If

@@ -358,11 +358,11 @@ Partial Public Class ClsReport2
                           ReportObjects.Item("txtBankTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gStrRepHeader
                     If intReportType = 1 Then
                         CType(objReport.m_Report.ReportDefinition.Areas.Item("PageHeaderArea1").Sections(0).
-                              ReportObjects.Item("txtRptTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = GetBusinessMessage(BusinessResource.Report, "lblDpExcessReport1", _
+                              ReportObjects.Item("txtRptTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = GetBusinessMessage(BusinessResource.ReportResource, "lblDpExcessReport1", _
                                                         mStartAcNo, mEndAcNo, mWorkingDate.ToString("dd/MM/yyyy"))
                     Else
                         CType(objReport.m_Report.ReportDefinition.Areas.Item("PageHeaderArea1").Sections(0).
-                             ReportObjects.Item("txtRptTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = GetBusinessMessage(BusinessResource.Report, "lblDpExcessReport2", _
+                             ReportObjects.Item("txtRptTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = GetBusinessMessage(BusinessResource.ReportResource, "lblDpExcessReport2", _
                                                         mStartAcNo, mEndAcNo, mvarStDate.ToString("dd-MM-yyyy"), mvarEnDate.ToString("dd-MM-yyyy"))
                     End If
                     If intReportType = 1 Then

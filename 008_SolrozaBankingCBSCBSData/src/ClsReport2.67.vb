@@ -600,27 +600,27 @@ Partial Public Class ClsReport2
                     ' be dates. Any other value leaves the title as designed in the report.
                     Select Case intAcSelection
                         Case 1
-                            CType(m_cr.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtRepTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = GetBusinessMessage(BusinessResource.ICBSAccountsRes, "lblPartyStatmentAcFrToAsonDate", strRegion, strRegion, strRegion)
+                            CType(m_cr.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtRepTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = GetBusinessMessage(BusinessResource.ReportResource, "lblPartyStatmentAcFrToAsonDate", strRegion, strRegion, strRegion)
 
                         Case 3
                             If mShowSecondDate Then
 
                                 If mBankNature Then
-                                    CType(m_cr.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtRepTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = GetBusinessMessage(BusinessResource.ICBSAccountsRes, "lblPartyStatmentAcSelectionFrTo", GetRegionDateMonthDescr(mWorkingDate), CDate(strRegion).ToString("yyyy"), mWorkingDate.ToString("MMMM - yyyy"))
+                                    CType(m_cr.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtRepTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = GetBusinessMessage(BusinessResource.ReportResource, "lblPartyStatmentAcSelectionFrTo", GetRegionDateMonthDescr(mWorkingDate), CDate(strRegion).ToString("yyyy"), mWorkingDate.ToString("MMMM - yyyy"))
                                 Else
-                                    CType(m_cr.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtRepTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = GetBusinessMessage(BusinessResource.ICBSAccountsRes, "lblPartyStatmentAcSelection3", CDate(strRegion).ToString("MMMM - yyyy"))
+                                    CType(m_cr.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtRepTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = GetBusinessMessage(BusinessResource.ReportResource, "lblPartyStatmentAcSelection3", CDate(strRegion).ToString("MMMM - yyyy"))
                                 End If
 
                             Else
-                                CType(m_cr.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtRepTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = GetBusinessMessage(BusinessResource.ICBSAccountsRes, "lblPartyStatmentAcSelection3", CDate(strRegion).ToString("MMMM - yyyy"))
+                                CType(m_cr.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtRepTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = GetBusinessMessage(BusinessResource.ReportResource, "lblPartyStatmentAcSelection3", CDate(strRegion).ToString("MMMM - yyyy"))
                             End If
 
                         Case 2
-                            CType(m_cr.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtRepTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = GetBusinessMessage(BusinessResource.ICBSAccountsRes, "lblPartyStatmentAcSelection2", strRegion)
+                            CType(m_cr.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtRepTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = GetBusinessMessage(BusinessResource.ReportResource, "lblPartyStatmentAcSelection2", strRegion)
 
                         Case 4
 
-                            CType(m_cr.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtRepTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = GetBusinessMessage(BusinessResource.ICBSAccountsRes, "lblPartyStatmentAcSelection4", CDate(vrStDate).ToString("dd/MMM/yyyy"), CDate(vrEnDate).ToString("dd/MMM/yyyy"), strRegion)
+                            CType(m_cr.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtRepTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = GetBusinessMessage(BusinessResource.ReportResource, "lblPartyStatmentAcSelection4", CDate(vrStDate).ToString("dd/MMM/yyyy"), CDate(vrEnDate).ToString("dd/MMM/yyyy"), strRegion)
 
                     End Select
                     ' The time parts are not zero-padded. For example, 9 h 5 min 3 s prints as
