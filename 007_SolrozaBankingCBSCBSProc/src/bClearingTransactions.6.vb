@@ -459,7 +459,7 @@ Partial Public Class bClearingTransactions
                                 Exit Function
                             End If
 
-                            strEventMsg = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0347"), objDlyPost.AcNo, Me.ChequeNumber, objDlyPost.Amount, Me.ClgType) & "|"
+                            strEventMsg = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, ""), objDlyPost.AcNo, Me.ChequeNumber, objDlyPost.Amount, Me.ClgType) & "|"
 
                             ' Progress is reported in batches. flgCtrVchPost is the batch size and
                             ' lngTotVch the vouchers still to report. For example, with 25 to go
