@@ -20,7 +20,7 @@ Partial Public Class clsReport4
                                       ByVal UserID As String, ByVal TerminalId As Integer, Optional ByVal dblStAcNo As Double = 0, Optional ByVal dblEnAcNo As Double = 0, Optional ByVal sBrCode As Integer = 0, Optional ByVal eBrCode As Integer = 0) _
                                       As CrystalDecisions.CrystalReports.Engine.ReportDocument
 
-        Dim rptObj As New Solroza.Banking.CBS.clsCallReport
+        Dim rptObj As New Solroza.Banking.CBS.CBSData.clsCallReport
         Dim dtDailyDep As New Data.DataTable
         Dim dt As Data.DataTable
         Dim dtSub As New Data.DataTable

@@ -178,7 +178,7 @@ Partial Public Class clsVELTAZOReport
 ByVal mToDate As Date, ByVal mFromAcNo As Double, ByVal mToAcNo As Double, ByVal mSanctionBy As Integer, ByVal mUserId As String, ByVal mTerminalId As Integer, ByVal mBranchId As Integer, ByVal mWorkingDate As Date, ByVal mAcType As String) As ReportDocument
 
 
-        Dim Cls As New ReportDesignStructures.clsCallReport
+        Dim Cls As New Solroza.Banking.CBS.CBSData.clsCallReport
         Dim DtTemp As New DataTable
         Dim mTempFld As String
 
@@ -302,7 +302,7 @@ ByVal mToDate As Date, ByVal mFromAcNo As Double, ByVal mToAcNo As Double, ByVal
         End Try
     End Function
     Public Function GetKGBSTMTStatement(ByRef blnData As Boolean, ByVal mDate As Date, ByVal mUserId As String, ByVal mTerminalId As Integer, ByVal mBranchId As Integer, ByVal mWorkingDate As Date, ByVal strRoundTitle As String) As ReportDocument
-        Dim Cls As New ReportDesignStructures.clsCallReport
+        Dim Cls As New Solroza.Banking.CBS.CBSData.clsCallReport
         Dim dt As New DataTable
         Try
             Dim strSQL As String
@@ -326,7 +326,7 @@ ByVal mToDate As Date, ByVal mFromAcNo As Double, ByVal mToAcNo As Double, ByVal
     End Function
 
     Public Function GetKGBSCSTFarmersStatement(ByRef blnData As Boolean, ByVal mDate As Date, ByVal mUserId As String, ByVal mTerminalId As Integer, ByVal mBranchId As Integer, ByVal mWorkingDate As Date, ByVal strRoundTitle As String) As ReportDocument
-        Dim Cls As New ReportDesignStructures.clsCallReport
+        Dim Cls As New Solroza.Banking.CBS.CBSData.clsCallReport
         Dim dt As New DataTable
         Try
             Dim strSQL As String
