@@ -1,0 +1,7269 @@
+Public Class EnumClass
+
+    Public Enum AcAccessEnum
+        Credit
+    End Enum
+
+    Public Enum AcAddEditEnum
+        ADD
+        Edit
+        AcEdit
+        AcAddEditModeEdit
+        bAdd
+        bEdit
+        Add_Renamed
+        Modify
+        Modification
+        Creation
+        AddMode
+        EditMode
+        ADD_Button_1
+        AcEditMode
+        AuthorisationMode
+        msqEdit
+        ModifyRecord
+        csAdd
+        csEdit
+        conAdd
+        conEdit
+        AcAdd
+    End Enum
+
+    Public Enum AcBaseType
+        Incomes
+        Advances
+        Loans
+    End Enum
+
+    Public Enum AcBaseTypeEnum
+        SafeCustody
+        Loans
+    End Enum
+
+    Public Enum AccessFromOtherBranchEnum
+        No
+    End Enum
+
+    Public Enum AccNatureEnum
+        anSystem
+    End Enum
+
+    Public Enum AccountBaseEnum
+        Loan
+        Deposits
+        PL
+        TermLoans
+        LoanAc
+        SBGroupAc
+        CurrntDepGroupAc
+        DeptGrpAc
+        GLAc
+    End Enum
+
+    Public Enum AccountBaseTypeEnum
+        Deposit
+        GeneralLedgerOrProfitAndLoss
+        Loan
+        OtherLiability
+        AccountBaseTypeLimit
+        AccountBaseTypeRecurringDeposits
+        AccountBaseTypeLoanAccount
+        LoanAdvance
+        Term_Deposits
+    End Enum
+
+    Public Enum AccountClass
+        GLAccount
+    End Enum
+
+    Public Enum AccountGetOptionsEnum
+        AccountGetAuthorise
+        FOREDIT
+    End Enum
+
+    Public Enum AccountHeadTypesEnum
+        LoanCharges
+        InsuranceCharges
+        DBMSCharges
+        BCShareCharges
+        PenalOnChgReceivable
+        LoanPenalInterest
+        LoanInterest
+        LoanDueInterest
+        NPAInterest
+        LoanDuePenal
+    End Enum
+
+    Public Enum AccountLienEnum
+        Released
+    End Enum
+
+    Public Enum AccountNatureEnum
+        SavingBankAccount
+        CurrentBankAccount
+        DepositsForPl
+        BankingAProfitLossAccount
+        IncomeDepition
+        Commision
+        OtherExpensesMinor
+        Others
+        Deposition
+        Todaly
+        OemiumA
+        CashGl
+        MiscrlAnouss
+        BadDoubtfulDebts
+        OtherExpenses
+        CashInHand
+        LoanAccount
+        Liability
+        MiscLiability
+        Expendeture
+        Income
+        InstrumentIssue
+        Loan
+        ProvisionAC
+        CITA
+        DemandDraft
+        PayOrder
+    End Enum
+
+    Public Enum AccountNaturesEnum
+        Liability
+        Asset
+    End Enum
+
+    Public Enum AccountNatureTypes
+        Loans
+        DepositAc
+    End Enum
+
+    Public Enum AccountOpeningProcessEnum
+        ScreenVerification
+        AcOpProcessMultipleAcCustomerChange
+        ACCOUNT_IN_MULTIPLECURRENCY
+        GeneralDetails
+        Signatures
+        JointNames
+        Nominee
+        PowerOfAttorney
+        StatisticsCodes
+        SuretyNames
+        LimitsAndSecurity
+        PenalIntCalculation
+        TDLinking
+        BulkAccountOpening
+        GeneralScreen
+        Joint
+        Signatory
+        Remarks
+        POW
+        Statistical
+        Limit
+        Surety
+        Loan
+        Disbursement
+        RepaySchedule
+        TDLink
+        Charges
+        DrInterest
+        CrInterest
+        PenalInterest
+        PenalInterestCalculation
+        AgclgInt
+        DepositMaster
+        Modify
+        AddLimitAndSecurity
+        CorrectionMenu
+        LoanAccountModification
+        AdminMails
+        Other
+        AcMembers
+        EditPowerOfAttorney
+        CurrentAccount
+        cfNone
+    End Enum
+
+    Public Enum AccountOperationModeEnum
+        SingleOperation
+    End Enum
+
+    Public Enum AccountPrimaryScreenProcess
+        YesInc
+    End Enum
+
+    Public Enum AccountProcessFlagEnum
+        Done
+        Not_Required
+    End Enum
+
+    Public Enum AccountProcessOverEnum
+        COMPLETED
+    End Enum
+
+    Public Enum AccountStatus
+        Dormant
+        InOperative
+        Operative
+        SuitFiled
+        Decreed
+        Recalled
+        WithdrawalsStopped
+        OperationsStopped
+        Closed
+        Frozen
+        Close
+    End Enum
+
+    Public Enum AccountStatusEnum
+        Closed
+        InOperative
+        eClosed
+        Redeemed
+        Account_Closed
+        Active
+        Frozen
+        Dormant
+        AccountClosed
+        InOperativeAccount
+        InCompleteApplication
+        CHEQUE_BOOK_NOT_ISSUED_ALLOWED
+        Freeze
+        RenewedAccount
+        OpenAccount
+        Written_off
+        asClose
+        Suspense
+        Dead
+        Inactive
+        ActiveDormant
+        InactiveDormant
+        ClosedAccounts
+        Cancelled
+        ClosedAccount
+        Regular
+        InactiveAc
+        dormantAccounts
+        Operative
+        Allocated
+        DeadAccount_2
+        NonOperative
+        StopPayment
+        asClosed
+        AcClosed
+        AcReserved
+        AcDormant
+        Close
+        Locked
+        ALBClosed
+        AccountStatusNotAvailable
+        AccountStatusInoperative
+        AccountStatusDormant
+        AccountStatusMinorStd
+        AccountStatusBookNotHanded
+        AccountStatusOnlyNonCashTrn
+        AccountStatusRenewal
+        AccountStatusSanctionRen
+        AccountStatusStockDue
+        AccountStatusInsuranceDue
+        AccountPassingWithAgainstClearing
+        AccountStatusDebit
+        AccountStatusVoucherGen
+        AccountStatusPassingIndRestrict
+        AccountStatusPendingClearing
+        AccountStatusOverDrawn
+        Suspende
+        Normal
+        Freezed
+        WithdrawalStopped
+        OperationsStopped
+        SuitFile
+        Decree
+    End Enum
+
+    Public Enum AccountTypeEnum
+        Loan
+        TermLoan
+        ODAccount
+        byLoanNatureADPC
+        byLoanNatureTL0
+        PayOrderAc
+        GLPL
+        GLCash
+        GL
+        PL
+    End Enum
+
+    Public Enum AccountTypesEnum
+        LoanAccount
+        ToChkForNewCrline
+        LoansAndAdvances
+        DepositAccounts
+        RecurringDeposits
+    End Enum
+
+    Public Enum AccStatusEnum
+        heOpen
+        heClosed
+        heConverted
+    End Enum
+
+    Public Enum AcFreezEnum
+        FreezeAc
+        FreezRejected
+        UnFreeze
+        UNFreezRejected
+    End Enum
+
+    Public Enum AcGroup
+        Account
+    End Enum
+
+    Public Enum AchenatureEn
+        RemitAcpointer
+        PtRemitGatewayAc
+        Cash
+    End Enum
+
+    Public Enum ActionTypeEnum
+        DML
+    End Enum
+
+    Public Enum ACTypeEnum
+        GL
+    End Enum
+
+    Public Enum ACTypeStatus
+        Deleted
+        Closed
+    End Enum
+
+    Public Enum AlertType
+        PromoScheme
+        InwardRequestByCMS
+        CreditClg
+        NPAMARKING
+        WEEKLYBALCONFIRMATION
+        DailyBalanceMessage
+        AdvanceOverDueAmtCA
+        AccountStatusChanged
+        NewChequeBookAllotted
+        NetBankingActiveDeactive
+        ICCRealised
+        Account_Signatory_photo_signature_is_changed
+        Changes_in_Customer_Photo_Signature
+        Address_Changes_in_Customer
+        RetOutwardCheque
+        RetInwardCheque
+        EmailAcctAct
+        LicenceExpireReminder
+        LimitAmountModified
+        InsuranceRenewal
+        WeeklyBalance
+        MonthlyBalance
+        Limit_Next_Review_Date_Due
+        LimitDocumentExpiry
+        SecurityStockExpiry
+        LimitExpiry
+        RDInstallmentDue
+        NextSIDue
+        LockerRentDue
+        BANK_GUARANTEE_MATURITY_ALERTS
+        STOCK_STATEMENT_DUE_ALERTS
+        Low_Balance
+        Debit_Interest_Rate_Change
+        Loan_Due_Instalment_Alert
+        Deposit_Maturity_Date_Due_Alert
+        bonaFideRefund
+        ChargesDebited
+        PayNSaveCash
+        SBInterestCredited
+        SBInterestDebited
+        cashDeositAtCashDeposit
+        CashWithdrawalAtATM
+        cashDeositAtATM
+        CashBackATPOS
+        Salary
+        InterestCode
+        InternetTransferToRegisteredBenepaidToBanks
+        InternetTransferToRegisteredBenepaidToOthers
+        InternetTransferToRegisteredBenepaidToInsurance
+    End Enum
+
+    Public Enum AlertTypesEnum
+        MobAlert
+        eBankAlert
+        EmailAlert
+    End Enum
+
+    Public Enum AllowAccessFromOtherBranchEnum
+        IsAllowed
+    End Enum
+
+    Public Enum AllowInternetTransactionEnum
+        NotAllow
+    End Enum
+
+    Public Enum ApprovalStatusEnum
+        Authorized
+    End Enum
+
+    Public Enum ApprovedYesNoEnum
+        APPROVED
+        UNAPPROVED
+        REJECTED
+        AUTHORISATIONTRANSACTIONDEFAULTVALUE
+    End Enum
+
+    Public Enum ASLiLBalAccNatEnum
+        gLiability
+    End Enum
+
+    Public Enum AuthenticationEnum
+        AuthDataUpdated
+        AuthUnauthorised
+        AuthTransactionCreated
+    End Enum
+
+    Public Enum AuthEnum
+        Authorised
+    End Enum
+
+    Public Enum AuthoEnum
+        PassEntry
+        RejectEntry
+    End Enum
+
+    Public Enum AuthoIDEnum
+        InterestPayment
+        AccountClosing
+        CustomerAccountPass
+        LimitAccount_Pass
+        AccountOpening
+        Supervisor
+        Mark
+        UnMark
+        None
+        CorrectionPass
+        _NA
+        NEW_RECORD
+        OLD_RECORD
+        Authorisation1
+        NoAuthorisation
+        OneStep
+        TwoStep
+        BackOffice
+        ModifyAutho
+        verificationAutho
+        ClosingOdAutho
+        LimitAuthorisation
+        Correction_Pass
+        LimitAutho
+        LimitModification
+        Limit_Acc_Security
+        Limit_Acc
+        UpdateIBsi
+        FirstUserModified
+        FirstUserAddNew
+        AllPass
+        Delete
+        Correction
+        FixedDeposit
+        DeleteAuthorisation
+        ICCSheetEntryAutho
+        IccSheetEntryBranchWiseAutho
+        Cash
+        LocalCheques
+        CashWithdrawal
+        TransferCheques
+        TDSubBatch
+        ClearingChequesCreditMulti
+        NewAccountCreditTransferClearing
+        NewAccountTransfer
+        ForwardBooking
+        ForwardBookingCorrection
+        DailyTransactions
+        Customer
+        CustomerCorrectionAutho
+        CustomerCorrectionSiBiAutho
+        SortedTrn
+        CustomerDeathAutho
+        CustomerDeathCorrAutho
+        CustomerInsolventAutho
+        CustomerInsolventCorrAutho
+        CustomerCompanyAutho
+        CustomerCompanyCorrAutho
+        Authorised_Customer_AuthoCorrection
+        AccountAutho
+        AccountCorrectionAutho
+        AccountFreezeAutho
+        AccountFreeze_LienAutho
+        AccountDelReqAutho
+        AccountDelCorrAutho
+        StopPaymentAutho
+        ExtendStopPaymentAutho
+        TDClose
+        CallBackAccount
+        UserCorrectionAutho
+        StandingInstructionAutho
+        StandingInstructionCancellationAutho
+        SignatureCorrectionHO
+        BillsLimitAmenwal
+        BillsAuthorise
+        OCCPaymentAuthorise
+        OCCCancellationAuthorise
+        OCBCReceiveAutho
+        BillsDueDateChange
+        OBCEntryAuthorise
+        OBCPaymentAuthorise
+        OBCDiscountAuthorise
+        OCCOBC_IntRate
+        ICCEntryAuthorise
+        ICCEntryBatchAuthoHOLevel
+        ICCChequeCancellationAuthorise
+        IBCEntryAuthorise
+        IBCChequeReceivedAuthorise
+        IBCChequeCancellationAuthorise
+        BillIBC
+        ICCReceiveAutho
+        LienAutho
+        LienCancellationAuthoNo
+        HBLFIVLSuretingEntry
+        HBLFIVLSuretingCorrection
+        Slip_Dd_Autho
+        Slip_Dd_Revalidation
+        Slip_Dd_Duplicate
+        Slip_Dd_LostBooking
+        Slip_Bc_LostBooking_Asstockifc
+        Slip_Dd_LostReversal
+        Slip_Bc_LostReversal_Asstockifc
+        Slip_Dd_Cancel
+        Slip_Dd_Rev
+        Slip_Bc_LostBooking
+        LostDDAutho
+        Slip_Bc_LostReversal
+        LostDDReversalAutho
+        Slip_Bc_Duplicate
+        LimitCorrectionAutho
+        FirstCashWithdraw
+        LockerDelReqAutho
+        LockerEffectiveDateCorrAutho
+        CustomerSecurity
+        CustomerSecurityCorrAutho
+        CustomerStockAutho
+        AccountStockAutho
+        FreezeLimitCreationAutho
+        FreezeLimitCorrAutho
+        ConstituentBankAutho
+        ConstituentBranchAutho
+        FundSweepingTrfAutho
+        CallBackAccountMark
+        CallBackAccountUnMark
+        IbitCodeAutho
+        IbitCodeCorrAutho
+        ECSRBIFileAutho
+        ECSRBIBalFileAutho
+        ECSMastAutho
+        AcTypeTranfer
+        AcTypeIBTTranfer
+        CustomerPIS
+        CustomerPIMCorrectionsAutho
+        CurrencyChestCash
+        CurrencyChestClearing
+        ClientDematAutho
+        ClientSharesTransAutho
+        ClientSharesTransSettle
+        MutualFundPurchase
+        MutualFundSale
+        BullionPurchase
+        BullionSale
+        PMPurchaseAutho
+        PMSaleAutho
+        CustomerSubsidy
+        SubsidyReceive
+        CFATransfer
+        CFAOBTTransfer
+        CustomerFreeze
+        CustomerFreezeAuth
+        ECSMastRegisterAutho
+        ECSMastDeregisterAuth
+        ECSMastReregisterAuth
+        EmailStatementAutho
+        ECS_IW
+        UserPasswordResetAuthoHO
+        BankCreditLine
+        BankCreditLineModify
+        transfervoucher
+        accountopen
+        accountcorrection
+        customeropen
+        customercorrection
+        chequebookIssue
+        ChequeBookDelete
+        StopPaymentspecific
+        StopPayRevokeIssue
+        NewLimitSanctioned
+        LimitCorrection
+        LienNoting
+        LienRelease
+        StandingInstructionAdd
+        standingInstructionCorDel
+        OCCBooking
+        OCCPurchase
+        OBCBooking
+        OBCPurchase
+        OBCDiscount
+        OCCOBCReceipt
+        ICCBooking
+        ICCCancel
+        IBCBooking
+        IBCCancel
+        IBCReceipt
+        ICCRemitToOwnBR
+        CreditLineCustBased
+        DDSTDRenewal
+        DDSTDDateChange
+        DDSTDADNewIntRate
+        DDSTDCorrection
+        POCancel
+        DDCancel
+        CFATransaction
+        CFATransactionAdvance
+        AT_PROCESSOVER_ACCOUNTS
+        AT_CLOSE_ACCOUNTS
+        AT_UN_FREEZE_CUSTOMER
+        AT_Freeze_Customer
+        AL_CheckBookIssue
+        AL_INWARD_CLEARING_STOP_CHEQUE
+        UnMarkCallBackAccount
+        ChequeLeftAuthorisation
+        Modification
+        Deletion
+        Create
+        AuthoIBCCharges
+        AuthoIBCRelease
+        AuthoIBCCancel
+        ICCCheckCancel
+        LienCancelAutho
+        LimitPass
+        LimitVerification
+        LimitAccount
+        LimitAccountDeletion
+        OCCOBC_RECEIVE
+        NewAcCustomer
+        NewAccount
+        ModifyAcCustomer
+        ModifyAccount
+        ModifyCustomer
+        AuthoStandingInstruction
+        AuthoStandingInstructionDelete
+        StopPayRv
+        StopPayRvFC
+        DayBookAutho
+        PurchaseAutho
+        DiscountingAutho
+        EntryAuthorise
+        PurchaseAuthorise
+    End Enum
+
+    Public Enum AuthOptionsEnum
+        Passed
+        Reject
+    End Enum
+
+    Public Enum AuthorisationEnum
+        Authorised
+        UnAuthorised
+        Un_Authorised
+        NotAuthorised
+    End Enum
+
+    Public Enum AuthorisationFlag
+        eNotAuthorised
+        eAuthorised
+    End Enum
+
+    Public Enum AuthorisationStatusEnum
+        UnAuthorised
+        Authorised
+        AuthorisationComplete
+        AuthorisationRejected
+    End Enum
+
+    Public Enum AuthorisationTypeEnum
+        Authorised
+    End Enum
+
+    Public Enum Authorised
+        [True]
+        No
+        Yes
+    End Enum
+
+    Public Enum AuthorisedEnum
+        UnAuthorised
+        Authorised
+        UNAUTHORISED_MODIFIED
+        yes
+        Edit
+    End Enum
+
+    Public Enum AuthorisedStatusEnum
+        enuNoAuthorisation
+    End Enum
+
+    Public Enum AuthorisedTransEnum
+        YesTransaction
+    End Enum
+
+    Public Enum AuthoriseStatusEnum
+        Pending
+        Authorised
+        Pending_Auth
+        Unauthorised
+        Confirmed
+        IsAuthorise
+        NotInitialize
+        Whom
+        ByWhom
+    End Enum
+
+    Public Enum AuthorityToOperateEnum
+        Others
+    End Enum
+
+    Public Enum AuthorizationEnum
+        SupAuthorised
+        eAuthorized
+        eRecordPassed
+    End Enum
+
+    Public Enum AuthStatusEnum
+        AS_Authorised
+        AS_Rejected
+        Pending
+        HoldForReversal
+        Reject
+    End Enum
+
+    Public Enum AuthToOperateEnum
+        MinOption_given_out_of_more_than_1
+    End Enum
+
+    Public Enum BalanceSheetEnum
+        Zero
+        Asset
+        Expenditure
+        Liability
+        Income
+    End Enum
+
+    Public Enum BankCrLineStatusEnum
+        TransactionDeleted
+    End Enum
+
+    Public Enum BankEnum
+        CoOperativeBank
+        ROK_RKI
+        ZalvezaSahakariBank
+        CBS
+    End Enum
+
+    Public Enum BankingMethodEnum
+        LoanOnCompoundInterest
+    End Enum
+
+    Public Enum BankingNatureEnum
+        Rural_Bank
+    End Enum
+
+    Public Enum BankingNatureType
+        Zonal
+        IndxDep
+        FinIncusion
+    End Enum
+
+    Public Enum BankNature
+        MicroFinance
+        CooperativeBank
+        PCPBL
+        RRBL
+        LCBL
+        DCCBL
+        Kucbl
+        Fennorix
+        Plusgiro
+        LansaDex
+        OBTERO_Bank_Ltd
+        Multi_Entry
+        LORRETOR_Bank
+        LORVIRA_Bank
+        AXIS_Bank
+        Corporative
+        Federation
+        CreditSociety
+        Treasury
+        eSourceIndosuez
+        eSourceStandardChartered
+        eSourceHSBC
+        eSourceIDBI
+        NABARD
+        BankOfDhaka
+        GujaratStateCooPBank_Ltd
+        JKBank
+        UrbanCooperative
+        SB2
+        SB2LB
+        SB2CB
+        MICR
+        BNTye
+        FenranixBank
+        BridafenBank
+        Urban
+        Cooperative
+        NBFC
+        GSCO
+        GSCMFACT
+        MEGHALAYA
+        BMCB
+        NonProfit
+        NAMASTE
+        UCB
+        NUTFB
+        CFA
+        ZENTAVIA
+        JPSF
+        CRBank
+        WellarixBank
+        ModelDevelopmentBank
+        ImpericialBank
+        IIBF
+        VCBank
+        Cooperative_Bank
+        InternetBanking
+        CoopBank
+        MICRO_FINANCE_PLUS
+        NomineesBank
+        SYNOROBank
+        ZALLETOKar
+    End Enum
+
+    Public Enum BankNatureEnum
+        BRISAREL
+        DortezaCathlolic
+        SYSALINBANK
+        GraminBank
+        ABC
+        IFT
+        BHARAT
+        Banking
+        PNB
+        BankNatureIMF
+        BankNatureJMCUB
+        BankNatureNBFC
+        BankNatureHFC
+        enmPlainVanila
+        enmNonCBS
+        std_Bank_XO_
+        az_Small_Finance_Bank
+        std_Bank_XOX_
+        az_Payment_Bank
+        eCooperativeBank
+        eNormalBank
+        RRB
+        PrimaryAgriculturalCoOpBank
+        Commercial
+        UrbanCoopBank
+        DistrictCoopBank
+        NABard
+        NABardFCI
+        Bharti
+        EBA
+        cbsSystemOnly
+        CoBanking
+        Urban
+        AnGramin
+        ApexBank
+        AlviRel
+        UrbanCooperativeBank
+        RegionalRuralBank
+        CBC
+        Regional
+        Nepal
+        CoopSanchayanPatra
+        Exporter
+        Cooperative
+        Goa
+        EvnoRix
+        DCCB
+        LORRATO
+        CoopBankRalnonor1
+        CyvelixMahilaSahakariCooperativeBank
+        Brb
+        IndianOverseas
+        AndhraPragathiGraminaBank
+        Karnataka
+        UtkalModule
+        Maharashtra
+        Gujarat
+        CreditSociety
+        eBUDDHIST
+        HO
+        Specialised
+        PrimaryUrbanInstitution
+        PrimaryAgric_Dev_Bank
+        Bank
+        NBFC
+        DDCC
+        NakkasiWala
+        AutoSansthaNationalised
+        Coop
+        CoopBankNewYML
+        SrnaEmployees
+        CommercialBank
+        DR
+        DRCoop
+        Mandal
+        Cherat
+        GBank
+        IBank
+        HBBank
+        CKGBBank
+        CKPBank
+        ForeignBank
+        ForCreditSupervisionBank
+        Rrbs
+        Forcbb
+        Isalami
+        ForAgriculturalBank
+        CentralCoopBank
+        BankOf11
+        CoOperativeBank
+        CoopCS2
+        Gramin_Bank
+        VELBEBEX
+        CBS
+        ILA
+        Er_De_CBS
+        GEN
+        ERP
+        Er_De_DBI
+        Thrift
+        MicroFinance
+        VallaLor
+        Dorvonia
+        ZenteFen
+        VALRELIO
+        FENSANOR
+        ZENBEFEN
+        BangladeshBank
+        InvestorServicesTORRELIA
+        GALTETRA
+        ExportImportBank
+        IIBBank
+        Syndicate
+        Ixriro_Bank
+        ZALRORIA
+        IFDS
+        EVBEFEN
+        CBD
+        GMS
+        Quasanex
+        IFINB
+        Norvirex
+        bsJodhpurBank
+        ruralbankmp
+        MELRETEC
+        PACs
+        CoopBank
+        NonCoopBank
+        Saving_Bank
+        Overdraft
+        Loan
+        TermLoan
+        PPF
+        UBI
+        BGB
+        AAB
+        JAKA
+        IOB
+        D_B
+        SFB
+        OBTERO
+        bnTypeRRB
+        IXVIVEX
+        ELLELIA
+        ZENRONIX
+        HUF
+        _AUCB_CBS_
+        BuildingSocietyBank
+        CooperativeMillsSamiti
+        SahakariBank
+        IndividualBank
+        StateCooperative
+        ObvoVia
+        ELRABEX
+        EVRIREN
+        CreditBank
+        Imprest
+        RegionalBank
+        Raldeza
+        Lanremex
+        JclCooperativeBank
+        MCoreCoOperativeBank
+        StandardChartered
+        gCoOpCentralBank
+        gIndependentBank
+        gPrimaryAgriCoop
+        gPrimaryCoOpBank
+        gUrbanCoOpBank
+        gStateCoOpBank
+        Mutual
+        Regular
+        NoFRILending
+        ARS
+        DAR
+        AgriCoopBank
+        U_C_B
+        RisingTide
+        Corporation
+        Federal
+        Raldeza_Bank
+        DistrictCentralCooperativeBank
+        boiCoOperative
+        BankOfIndia
+        Other_Private
+        TALNORIO_CO_OPERATIVE_BANK_LTD_HUBLI
+        DRANOTRA_KOOTA_URBAN_COP_BANK_KENGERI
+        SelveTec
+        AgricultureDevBank
+        ZalviTec
+        Priverel
+        Lantevio
+        WeakerSection
+        Tier1Bank
+        VCB
+        PL
+        Handicrafts
+        Customer_Web_Bank
+        DenaBank
+        IDBI
+        Islamic
+        SGB
+        Kerala
+        J_K
+        MelvoNor
+        Ixlarex
+        Obnelio
+        Bhutan
+        NBE
+        Bahrain
+        Dewa
+        Pakistan
+        NewZealand
+        RenroRenNidhiLtd
+        Urban_Cooperative
+        NonEliminatingBank
+        MunicipalBodies
+        Generic
+        CoopSociety
+        SBI
+        FENMELIO
+        [Private]
+    End Enum
+
+    Public Enum BankNatureLDB
+        District
+        Tahsil
+        Thana
+        Block
+        Gram
+        LDBBlock
+        LDBDistrict
+        LDBGram
+        LDBMajhara
+        LDBTahsil
+        LDBThana
+    End Enum
+
+    Public Enum BankNatureTypes
+        Pune
+        Andra
+    End Enum
+
+    Public Enum BankProcessInEnum
+        CBSInd2_11
+    End Enum
+
+    Public Enum BankSysNature
+        JCB
+        SongyaBankingsystem
+    End Enum
+
+    Public Enum BaseAccountTypeEnum
+        TermDepositAc
+        Loan
+        BorrowalAccountType
+        CashCredit
+    End Enum
+
+    Public Enum BaseAcType
+        Loan
+        cSavings
+        cCurrent
+    End Enum
+
+    Public Enum BaseAcTypeEnum
+        Loan
+    End Enum
+
+    Public Enum BaseBillType
+        LocalZonal
+        Outstation
+        Clearing
+        FOutstation
+        FLocal
+        FClearing
+    End Enum
+
+    Public Enum BaseType
+        Loan
+        GL
+        Deposit
+        Bank
+        Employee
+        Split
+        Loans
+        Assets
+    End Enum
+
+    Public Enum BaseTypeEnum
+        enmLoans
+        enmAdvances
+        Deposit
+        OtherAccount
+        Loans
+        Others
+        Banks
+        ClearingBillsBase
+        ClearingBillsForward
+        OutStationBillsBase
+        Loan
+        CashCredit
+        GL_ACCONUT_TYPE
+        PL_ACCOUNT_TYPE
+        Gold
+        SundryCreditors
+        GL
+        BankAccounts
+        Suspense
+        Expense
+        TermLoanAc
+        LineOfCredit
+        CCAC
+        LNAC
+        GLAc3
+        SBAC
+        SBLN
+        CDAC
+        baseLoan
+        baseAdvance
+        Borrowers
+        CashInTransit
+        All_Transaction
+        BaseGroup
+        SBCA
+        KhataBook
+        DailyDeposit
+        LoanAccount
+        FixedDeposit
+        eODAccount
+        eCurrentAccount
+        LoansType
+        Term
+        InterBankLoan
+        bLoan
+        Term_Deposits
+        Saving_Bank_Current
+        OD_CC_LOAN
+        Safe_Deposit_Loacker
+        Assets
+        PuklaAccounts
+        SchemeAccounts
+        NonCustomerAccounts
+        CashBook
+        Mis
+        InvestmentAccounts
+        DepositLoan
+        CustomerAccounts
+        bstDeposit
+        bstBadLoans
+        bstProfitAndLoss
+        bstLockerSecurityAccount
+        bstLoan
+        bstCashCredit
+        Borrowings
+        BranchCash
+        LoanAccounts
+        Lockers
+        Loans_and_Advances
+        Deposits
+        LoansAndAdvances
+        GLPL
+        SecuredAdvances
+        StaffLoans
+        Cash
+        Earnings
+        Businessman
+        SSI_ACCOUNT
+        NRIs
+        StaffSBAc
+        BaseGL
+        BaseSB
+        BaseCA
+        gClientDeposits
+        gLoansAndAdvances
+        gTermDeposits
+        gGeneralLedger
+        SavingAccounts
+        CurrentAccounts
+        BorrowingAccounts
+        All
+        BorrowerAccount
+        GeneralLedgerAccount
+        CurrentAccount
+        CurrentLoanAccounting
+        FD
+        General
+        Advance
+        Locker
+        Recurring
+        IndividualCC
+        NRICC
+        TrustCC
+        CorporateHouseCC
+        HighNetworthIndCC
+    End Enum
+
+    Public Enum BaseTypeEnums
+        btReceivableAsset
+        btLoans
+        btDeposits
+        btCashCredit
+    End Enum
+
+    Public Enum BaseTypesEnum
+        Asset
+        NostroBase
+        Deposit
+        Loan
+        GL
+        Subsidiary
+        General
+        BankCustomer
+        cusAccountLoan
+        CusAccountMargin
+        cusAccountRegular
+    End Enum
+
+    Public Enum BCPOStatusEnum
+        IS_PO
+        REVAL
+        IS_LD
+        RE_b_TT_L
+        DUPLICATE
+        RE_Inst_TT
+        REVAL_AUTH
+        Paid
+        STOP_PAY
+        Instruction_Not_Found
+        Remitted
+        Payment_Stopped
+        Revalidated
+        DraftIssued
+        DraftreverseAuthorised
+        DuplicateDraftWithBc
+        DraftDamageOrLostReissueWithBc
+        DraftDamageOrLostReissueWithoutBc
+        Issuedinbalance
+        Revalued
+        CopyIssued
+        Ready
+        BCPOCancelled
+        BCPOValidated
+        BCPODuplicateIssued
+        L
+        Payed
+        Cancelled
+        CancelValidated
+        freeze
+        Returned
+        Pending
+    End Enum
+
+    Public Enum BillLimitOperationType
+        AddEdit1
+        AddEdit2
+        AUTHORIZE
+        UnAuthorise
+        UpdateLimitList
+    End Enum
+
+    Public Enum BillLimitType
+        ProduceLimit
+        CirculateLimit
+        CombinedLimit
+        CashLimit
+        ChequeLimit
+        PayOrderLimit
+        CashOrderLimit
+        DraftLimit
+        BillsLimit
+        Purchase
+        Discount
+        Combined
+        OCC
+        LimitTypeAll
+    End Enum
+
+    Public Enum BillsControlFields
+        BillsVostroAc
+        BillsNostroAc
+        BillsAgentChargeAc
+        BillsPostageAc
+        BillsTelegramChargeAc
+        BillsLateChargesAc
+        BillsIncidentalChgAc
+        ServiceTaxAc
+        BillsInsuranceChgAc
+        BillsLoanInterestAc
+        BillsLoanODAc
+        BillsForexGainAc
+        ServiceTaxCreditAc
+        TypeCode
+        OBCPOGLAC
+        callingcode
+        chqreturnchrgplac
+        CODE
+        commincomeplac
+        commpaidplac
+        description
+        discountglac
+        GLNo
+        interestrecplac
+        marginglac
+        miscpaidplac
+        miscincomeplac
+        miscexpplac
+        obcadvglac
+        odintrecvplac
+        OthBankDDIssueGLAc
+        postageincomeplac
+        postagepaidplac
+        purchaseglac
+        rebateexpplac
+        SelfBrAdvGLAc
+        Status
+        GLAc
+    End Enum
+
+    Public Enum BillsControlTypeEnum
+        iDDControl
+        iUPControl
+        iMTControl
+        iOutwardBillControl
+        iBillPaymentControl
+        iMailTransferControl
+        iICCCOntrol
+    End Enum
+
+    Public Enum BookingClgTrnOption
+        CMSTrn
+        [Return]
+        OutwardClearing
+        BillPayableWithCheque
+        CustomerCredit
+        BankCredit
+        KscoopReturn
+        NonCBSOutClgAdvises
+        CancelledCheques
+        SCWSCredit
+        SCWSDebit
+        Clearing
+        ClgMultipleCrColl
+        MulipleCreditAcBookingClearing
+        BookingClgcashnote
+        bookingClgMetals
+        BookingClgCashNotePayment
+        BookingClgMetalsPayment
+        BookingClearing1
+        bookingClearing2
+        bookingClgCurrenyPaymentOrder
+        ServiceCashNote
+        RecurringClg
+        ClearingInput
+        SPEEDCLG_REC
+        SPEEDCLG_PAY
+        ChqRetREC
+        BookingReleaseReceipt
+        EXPIRY
+        S_Trn
+        FDA_CLOSE_INT_TDS
+        FDA_CLOSE_INT_TDS_Reversal
+        Regular
+        MULTIPLEBOOKING
+        MultipleCredit
+        Normal
+        CollDeptCrParkingGL
+        GLCredit
+        GLDebit
+        CreditInstalmentCollection
+    End Enum
+
+    Public Enum BookingMultiIndicator
+        MULTIPLE
+    End Enum
+
+    Public Enum BookingTrnTypeEnum
+        Cash
+        TransactionByTransfer
+        OCC
+        Clearing
+    End Enum
+
+    Public Enum BooleanDataEnum
+        BooleanTrue
+    End Enum
+
+    Public Enum BooleanDataNullEnum
+        Yes
+        No
+    End Enum
+
+    Public Enum BooleanEnum
+        TrueValue
+        BYes
+        BooleanFalse
+        BooleanTrue
+        [FALSE]
+        [TRUE]
+        BoolTrue
+        YES
+        NO
+    End Enum
+
+    Public Enum BorrowerAcEnum
+        CashCredit
+    End Enum
+
+    Public Enum BorrowerTypeEnum
+        LoanAccount
+    End Enum
+
+    Public Enum BranchConst
+        ALLBRANCHES
+    End Enum
+
+    Public Enum BranchMastTokenTypesEnum
+        gNo
+    End Enum
+
+    Public Enum BranchMastYesNoEnum
+        gYes
+    End Enum
+
+    Public Enum BranchModeEnum
+        NotInMaintenance
+    End Enum
+
+    Public Enum BranchStatusEnum
+        BankingOnline
+        Off_Line
+        Yes
+        HeadOffice
+        OfflineRemote
+        BrClose
+        BrOpen
+        HODayBegin
+        Normal_Branch
+    End Enum
+
+    Public Enum BranchType
+        HeadOffice
+    End Enum
+
+    Public Enum BranchTypeEnum
+        HeadOffice
+        enmHO
+        TempBranch
+        RegionalOffice
+        Service_Branch
+        HO
+        BranchYN
+        Agency
+        Bank
+    End Enum
+
+    Public Enum ButtonMode
+        btnFind
+        btnAdd
+    End Enum
+
+    Public Enum CardProdStatusEnum
+        cpsFinalStage
+        cpsSingleStage
+    End Enum
+
+    Public Enum CardProductionStatus
+        CardClosedStatus
+    End Enum
+
+    Public Enum CashbookAccountNatureEnum
+        Undefined
+        IBCrRetailHD
+        IBDrTillAccount
+    End Enum
+
+    Public Enum CashierTransactionsStatusEnum
+        Detail_Entry_Rejected
+    End Enum
+
+    Public Enum CashierTypeEnum
+        None
+        CashPayment
+        CashReceipt
+    End Enum
+
+    Public Enum CBSAuthorisationEnum
+        Unauthorised
+        Authorised
+    End Enum
+
+    Public Enum CBSBankTypeEnum
+        HO
+    End Enum
+
+    Public Enum ChangeAuth
+        Authorized
+    End Enum
+
+    Public Enum ChangeEnum
+        Changes
+    End Enum
+
+    Public Enum ChangeHistoryEnum
+        Authorised
+        Unauthorised
+    End Enum
+
+    Public Enum ChargeBaseTypeEnum
+        TransactionBase
+        SlabBase
+    End Enum
+
+    Public Enum ChargesPatternIdEnum
+        IntrstPymntCmsn
+        DDcommission
+        StandingInstDDComm
+        StandingInstDDExch
+        StandingInstSICharges
+        StandingInstPostage
+        OBCPostage
+        OBCCommission
+        PostageChargesOnBankInstruments
+        commisionOnBankInstruments
+    End Enum
+
+    Public Enum ChargesTypeEnum
+        IBCCommission
+        IBCPostage
+    End Enum
+
+    Public Enum CheckEnum
+        Check_Yes
+    End Enum
+
+    Public Enum ChequeBookIndicatorEnum
+        Cancelled
+        gChqBookStopPayed
+    End Enum
+
+    Public Enum ChequeBooksIndicator
+        Removed
+    End Enum
+
+    Public Enum ChequeBookStatusEnum
+        ChequeLost
+        ChequePosted
+        ChequeIssued
+        ChequeVerifying
+        ChequeReceived
+        PostedToClosed
+        PostedToInProcess
+        PostedToUnused
+        IscFrTd
+        ChqCancelled
+        ChqUnIssued
+        ChqStopPayment
+        NotAuthorised
+        [ReadOnly]
+        Paid
+        StopPayment
+        Reserved
+        Valid
+        ClosedAcResidue
+        Cancelled
+        Used
+        NotFound
+        IssuedforClearing
+        ChequePaid
+        Available
+        Cleared
+        gChqCancelled
+        gChqIssued
+        gChqUsed
+    End Enum
+
+    Public Enum ChequeStatusEnum
+        Canceled
+        NotCleared
+    End Enum
+
+    Public Enum ChequeTypeEnum
+        Transfer
+        Cash
+        Clearing
+    End Enum
+
+    Public Enum ChgApplyAmtTypeEnum
+        PrevQtr
+        AvgMonthly
+        AvgQuarter
+        AlwaysWaive
+        OutstandingAmt
+        ODAmt
+        UTRSAmt
+        BlockValue
+        FullAmount
+        AverageBalance
+        MinimumBalance
+        LimitBalance
+        DebitMoneyUtilised
+        ControlMoneyDues
+        FixedAmount
+        FixedAmtWithTurnOver
+        Slab
+        SlabWithProgWOff
+        AccountBalance
+        Limit
+        TotalLoanAmt
+    End Enum
+
+    Public Enum ChgCalBaseTypeEnum
+        ChgDefined
+        AnyOneOfStat
+        AnyStatement
+        ApplyNumPayAcrossPeriod
+        ChequeBook
+        ChequeBookStat
+        DDPaidNotDeptd
+        DepositCharges
+        MiniBalStat
+        MinimumBalStat
+        TermDeposit
+        MinBalStatForAdd
+        AvgBalJoinHolder
+        FixedBasedOnEntryLeaf
+        FixedBasedOnWithdrawal
+        FixedBasedOnBoth
+        FixedOnAmtForCashWithdrawal
+        FixedForDaysBelowMinimumBalance
+        FixedBasedOnDaysBelowMinimum
+        FixedBasedOnMonthsBelowMinimum
+        FixedBasedOnAvgBal
+        FixedOnLimit
+        FixedForUnutilLimit
+        FixedOnCashDeposit
+        FixedOnCashWithdrawal
+        SpecialTransactions
+        FixedOnTrnAmount
+        Perc
+        Rate
+        MinCharge
+        Factor1
+        ClearCharge
+        DayDebit
+        MonthBll
+        AvgAmount
+        Limit
+        UtilLimit
+        DebitOpr
+        NoOfWithDrawal
+        NoOfDr
+        TranAmt
+        Folio
+        Entries
+        Leaves
+        Withdrawals
+        Deposits
+        DaysBelowMinBal
+        MonthsBelowMinBal
+        AverageBalance
+        UnUtilisedLimit
+        CashDeposits
+        CashWithdrawals
+        Transfers
+        TransAmount
+        FolioEntryLeaves
+        ChqLeavesIssued
+        DDPOStmpLeavesIssued
+        BasisLeavesWithDraw
+        AllWithDrawal
+        DaysBelowMinLmt
+        MthsBelowMinLmt
+        FlatCharge
+        BasisLimit
+        BasisLimitUnutil
+        BasisDeposit
+        Cashtransaction
+        BasisLeavesTransfer
+        BasisAmount
+        CashDepositForAmount
+        InterBranchTrnChg
+        AllWithDrawalEntry
+        MthsBelowMinLmtSingVch
+        Lockeroperation
+        chrNoOfDebitsNOrLEQVE
+        chrNoOfCreditsNOrGEQVE
+        chrDOrSPLedgerType1_2
+        chrFOrSPLedgerType4_1
+        chrFOrSPLedgerType4_2
+        chrFOrSPLedgerType4_3
+        chrFOrSPLedgerType4_4
+        chrAddressChngOrChqRet
+        chrIndividualType
+        chrCapLimitExcessAmt
+        chrCapLimitExcessCr
+        chrNoOfChgTransactions
+        chrNoOfOvrLimitNOrGEQVE
+        chrOverdrawnAmount
+        SancAmt
+        GrantAmt
+        CurrentLimitAmt
+        AccountBal
+        StockBal
+        DebitBal
+        InterestBal
+        LimitAmt
+        CurrentLimitDebkBal
+        LimitDebitBal
+        GovtExpr
+        DroppLinesWithdraw
+        DrawingPowerBal
+        AdhocLimit
+        NoOfFolioEntryDebit
+        NoOfFolioEntryTotal
+        NoOfFolioEntryCredit
+        MonthlyMinBal
+        UnutilizedLimit
+        NoOfCashDeposit
+        NoOfCashWithdrawal
+        TransferDebit
+        AMTTYPE
+        FOLIOENTRIES
+        NOTEMARGINAMT
+        MONEYWITHWITHDRAWAL
+        DAYSBELOWMINIMUMBALANCE
+        MONTHSBELOWMINIMUMBALANCE
+        UNUTILISELIMIT
+        MONEYDEPOSIT
+        CASHWITHDRAWAL
+        OVERDRAFTLIMIT
+        LIMITBALANCE
+        BaseTypeFolioEntryLeaves
+        BaseTypeBranchCharges
+        BaseTypeLeafRatio
+        BaseTypeCashWithDraw
+        BaseTypeAllWithDraw
+        BaseTypeDurBelowAmt
+        BaseTypeMonthBelowAmt
+        AvgBal
+        BaseTypeUnUtilLimit
+        BaseTypeCashDep
+        CashWithDrawalForDraftMrkt
+        CashDeposit
+        CashReceiptEntryByVouchNo
+        BaseTypeChgForInterBranchTrn
+        WithdrawalAmount
+        BaseTypeMonthBelowAmtToSingleVch
+        LockerCashDeposit
+    End Enum
+
+    Public Enum ChgCalcBasisEnum
+        None
+        AvgBal
+        MinBal
+        Limit
+        LastFinYearIntPaid
+        LastSingleYearInt
+        FlatType
+        AppTrnTypeCashRcpt
+        AppTrnTypeCashRcptByVouch
+        AppTrnTypeInterBranch
+        AppTrnTypeCashPayment
+        AppTrnTypeNoOfOperationinPeriod
+    End Enum
+
+    Public Enum ChgCalFunction
+        Flat
+        Periodic
+        Slab_On_Balance
+        Slab_On_Transactions
+        TrnPartLiq
+        ByFunction
+        NotConfigured
+        NoApplicability
+        Periodical
+        AverageLive
+        AnyDrOD
+        AverageStat
+        AnyDrStat
+        AlwaysWaive
+        chrImpossible
+        chrNoOfDebits
+        chrPeriodical
+        chrFlatAndADP
+        chrFlatAndF
+        chrADPAndLeaveFlat
+        chrLeaveFlat
+        NoAcNoRecordFound
+        PartialChgDueOnBlockValueArrear
+        PeriodicalCharge
+        PartialChgDueOnArrear
+        PartialChgDueOnCurrLimit
+        FullChgDueOnArrear
+        FullChgDueOnCurrLimit
+        TransactionCharge
+        AccountTypeCharge
+        BaseTypeCharge
+        GetChgOnAmtnBThatType
+        GetChgOnAmtType
+        GetChgForBaseType
+        GetChgOnFlat
+        GetError
+        enuTrnChgForAmntNBaseType
+        enuTrnChgForAmtTypeOnly
+        enuTrnChgForBaseType
+        enuSysChgOnlyFlatFormula
+        enuSysChgOnlySTRuleFormula
+        enuSysChgOnlyVarRules
+        ErrFun
+        FlatAndAmountBT
+        FalatAmt
+        FlatBaseTypeOnly
+        FlatChgType
+        ChgIndModuleCalc
+    End Enum
+
+    Public Enum ChgGroupEnum
+        None
+        Closing
+        BookIndent
+        ChqBook
+        clgret
+        DemandDraft
+        FolioCharges
+        ObCheque
+        OurCheque
+        Statements
+        StopPayment
+    End Enum
+
+    Public Enum ChqBookPrintStatus
+        NotPrinted
+        Printed
+    End Enum
+
+    Public Enum ClearingPostCreditEnum
+        PostCreditsDayEnd
+        ReleasesOverdraftDayEnd
+        gNormalCreditClgPosting
+        CreditAutoPosting_OtherThanPendingForfiltration
+        PostClearing
+        ReleaseClearing
+        Post_by_Dr
+        Post_by_Cr
+        byEnquiry
+        Credit
+        PostCreditWithNoClearng
+        PostingCredit
+        ClearingPasstoAuthroisation
+        ClearingTypePosting
+        ClearingTypeCredit
+        OnlyPostcredit
+        Posting_Cr
+        UnPosting_Cr
+        Not_Posted
+        Returned
+        CreditCleared
+        IsPosted
+        IsReadyToPost
+        Process_Ready
+        Process_UnClear
+    End Enum
+
+    Public Enum ClearingTakenFromEnum
+        LoanClosing
+    End Enum
+
+    Public Enum ClearingTypesEnum
+        Instrument
+        ACH_Debit
+        ACH_Credit
+        Back_Value_Clearing
+        Emergency_Clearing_Dr
+        Emergency_Clearing_Or
+        All_
+        NotClearingType
+        HighValue_Clg
+        CTS
+    End Enum
+
+    Public Enum ClearingVchrTypeEnum
+        LoanClosing
+        NewFD
+        NewRD
+        LoanPrecloser
+        LoanSubsidy
+    End Enum
+
+    Public Enum ClearVoucherTypeEnum
+        IWCL_CLgRtn
+    End Enum
+
+    Public Enum ClgTransTypeEnum
+        Unposted
+    End Enum
+
+    Public Enum ClientTypes
+        MISATRA
+    End Enum
+
+    Public Enum ClrTypesEnum
+        utilityService
+    End Enum
+
+    Public Enum CommandTimeOutEnum
+        Time_3_Min
+    End Enum
+
+    Public Enum CommonStatusEnum
+        comModified
+        comReturned
+    End Enum
+
+    Public Enum CoreBankingEnum
+        dSwitchOff
+    End Enum
+
+    Public Enum CoreBankingStatusEnum
+        None
+    End Enum
+
+    Public Enum CorrectionStateEnum
+        Edited
+    End Enum
+
+    Public Enum CPCSStatus
+        Live
+        Received
+    End Enum
+
+    Public Enum CRDR
+        Member_Deposits
+        Interest_Received
+        CREDIT
+        DEBIT
+    End Enum
+
+    Public Enum CrDrEnum
+        Cr_
+        Debit
+        Credit
+        ClearingDebit
+        Cheque
+        vDebit
+        vCredit
+    End Enum
+
+    Public Enum CRDRIndicatorEnum
+        PostDatedPayment
+        Deposit
+    End Enum
+
+    Public Enum CrDrTypeEnum
+        CreditTransaction
+        Transaction
+        Transaction_Trf_Corporation
+    End Enum
+
+    Public Enum CrDrTypesEnum
+        VirCR
+        Debit_Cr
+        Credit_Cr
+        Debit_Dr
+    End Enum
+
+    Public Enum CreditDebitEnum
+        Transfer
+        Debit
+        Credit
+        Contra
+    End Enum
+
+    Public Enum CreditDebitType
+        Debit
+        Credit
+    End Enum
+
+    Public Enum CreditStatusEnum
+        Pending
+    End Enum
+
+    Public Enum CreditType
+        Debit
+    End Enum
+
+    Public Enum CtlModuleTypeEnum
+        LoanS
+    End Enum
+
+    Public Enum CummNonCumm
+        NonCummulative
+    End Enum
+
+    Public Enum CurrCodePosEnum
+        Before
+    End Enum
+
+    Public Enum CurrencyEnum
+        DraftVoucher
+        MailTransferVoucher
+        TelegrafTransferVoucher
+        DebitCurrency_Base
+        CreditCurrency_Base
+    End Enum
+
+    Public Enum CustomerTypeEnum
+        AllCustomer
+        IsSuspiciousCustomer
+    End Enum
+
+    Public Enum CustomerTypesEnum
+        bvtPPFAcs
+        PersonAsCustomer
+        PersonsGroup
+        Internal_Accounts
+        Bank_Customer
+        Individual
+        Corporate
+        NonResidentCitizen
+        BusinessHouse
+        Trust
+        HNI
+        Society
+    End Enum
+
+    Public Enum DailyDailyTransAuthorizationEnum
+        Authorised
+    End Enum
+
+    Public Enum DailyDepEntryStateEnum
+        ddsAll
+        ddsGeneratedData
+        ddsVoucherGenerated
+        ddsAltered
+        ddsCommNotCalculated
+        ddsVouGenConfirm
+        ddsAlterConfirm
+        ddsCommCalConfirm
+    End Enum
+
+    Public Enum DailyTrnTypeEnum
+        Charges
+        PLEntry
+        LedgerTransfr
+    End Enum
+
+    Public Enum DataBaseTypeEnum
+        Oracle
+        SQL
+        fSQL
+        SQLServer
+        MSSQL
+        OracleDB
+        SqlDB
+        SqlDataBase
+        OracleDataBase
+        DBTYPEMSSQL
+        DBTypeOracle
+        Database_Oracle
+        SQLServerDataBase
+        Access
+        Oralce
+        MYSQL
+        OraClient
+        MsAccess
+        OLEDB
+        OracleClient
+        SQLClient
+        MSAcess2000
+        dbOracle
+        Ole
+        OraDB
+        POSTGRESQL
+        VB6SqlServer
+        clsORACLEDB
+        ORA
+        Oracle8i
+        DATABASE_TYPE_SQLSERVER
+        DATABASE_TYPE_ORACLE
+        ODBC
+        DB2
+        Type_Oracle
+        OracleNative
+        SQL_Server
+        ORCL
+        Sybase
+        SQLServer2005
+        MSSq
+        Microsoft_SQL_Server
+        Oracle_Server
+        CBSSqlClient
+        CBSODP
+        dbtSQLServer
+        dbtOracle
+        DBMSOracle
+        SqlDBTypeServer
+        OracleDBType
+        SQLOLEDB
+        dbMSSQL
+        OracleOLE
+        MicrosoftSQL
+        MS_SQL_Server
+        msOracle
+        eDBOracle
+        SQLNCLI
+        DataBaseTypeOracleClient
+        OraOleDB
+        Oracle10G
+        MSSQLServer
+        DBOra
+        DBSQL
+        xml
+        Logic_Oracle8i
+        DataBaseTypeOracle
+        SQL_SERVER_DB
+        ORACLE_DB
+        SQLServerDB
+        ORACLE_
+        ITZOracle
+        Oracle9i
+        SQLZero
+        SQLBase
+        OleDbAccess
+        dbSQLServer
+    End Enum
+
+    Public Enum DataIndicatorEnum
+        diTransactionFlag
+        diUnAuthorised
+        diDeletedTransaction
+    End Enum
+
+    Public Enum DataSelectEnum
+        EODPDSchemeProv
+        EODSchemeProv
+        AllRecords
+        ActiveRecords
+        PartiesInvolved
+        AllInvolved
+    End Enum
+
+    Public Enum DataUpdateEnum
+        Insert
+        AddNew
+        Update
+        EditRecord
+        NewRecord
+        Add_Record
+        Modify
+        Add
+        SaveNew
+        InsertMode
+        Edit
+        Create
+        AddMode
+        enuInsertData
+        Insert_Record
+        NewDataMode
+        NewEntry
+        UpdateDataMode
+        action_insert
+        updNewRecordMode
+        InsertData
+        dbLMAdd
+        dbLMUpdate
+        UpdateData
+        bAdd
+        bEdit
+        InsertRec
+        UpdateRec
+        InsertOnly
+        enuInsertMode
+        enuUpdateMode
+        InsertAll
+        DataEntry_Add
+        Create_record
+        ModifyRecord
+        AddNewMode
+        EditMode
+        INSERT_DATA_MODE
+        edInsert
+        edEdit
+        OverWrite
+        iUpdate
+        DataNew
+        DataEdit
+        enuInsert
+        UpdateAll
+        RefreshData
+        AllData_Update
+        AllData_Insert
+        adModeAddNew
+        Insert_Data
+        Update_Data
+        dAddMode
+        InsertRecord
+        InsertNew
+        UpdateCurrent
+        GetStructureForInsert
+        AddNewRecord
+        AddNewData
+        ModifyMode
+        UpdateRecord
+        InsertUpdate
+        dAdd
+        UpdateMode
+        DataAddMode
+        cDataUpdate
+        cDataInsert
+        NewData
+        Add_Mode
+        Update_Mode
+        PartialUpdate
+        chInsert
+        chUpdate
+        enmAdd
+        StartNewRecord
+        duForDailyVoucher
+        iAdd
+        Adding
+        AddFlag
+        ModifyFlag
+        enuUpdate
+        dbAddNew
+        dbEdit
+        Append
+        enumInsert
+        Add_Renamed
+        Update_Renamed
+        NEW_RECORD
+        ModifyData
+        UpdateDetails
+        DataMode_Insert
+        DataUpdateAdd
+        DataUpdateEdit
+        dEdit
+        diInsertMode
+        EditDataMode
+        enuDAInsert
+        enuDAUpdate
+        gUpdate
+        gInsert
+        VoucherEntry
+        DailyInsert
+        InsertAsNew
+        AuthRecord
+        duAdd
+        duUpdate
+        DatainsertMode
+        DatauPdateMode
+        daUpdate
+        OldDataMode
+        ForModify
+        Insert_Mode
+        enuModify
+        mInsert
+        dupAdd
+        dupEdit
+        DataInsert
+        iuInsertDefault
+        InsertFlag
+        UpdateFlag
+        Delete
+        NewRecordMode
+        UpdateExisting
+        glUPDATEMODE_NEW
+        glUPDATEMODE_MODIFY
+        gAddNewRecord
+        dUpdate
+        conNew
+        conUpdate
+        InserMode
+        daAdd
+        daEdit
+        dCreateAuth
+        dModifyAuth
+        OnlyUpdate
+        DBADD
+        DBUPDATE
+        Save_Mode
+        AddData
+        InsertDataMode
+        Updating
+        AddCase
+        Save
+        UpdateLoan
+        eUpdate
+        eInsert
+        Updation
+        Insertion
+        Authorise
+        eduInsert
+        eduUpdate
+        Modified
+        giDataUpdateInsertMode
+        giDataUpdateRecordChange
+        FormAddMode
+        adAddNew
+        duAddNew
+        UpdateOnly
+        duEnumUnlock
+        CBSAdd
+        Editing
+        Edit_Record
+        DataAddNew
+        ModifyAll
+        ForInsert
+        eInsertData
+        MonthEndInsert
+        MonthEndUpdate
+        Main
+        RecUpdate
+        DataInsertion
+        DataUpdation
+        Success
+        EnumInserted
+        enmInsert
+        enmUpdate
+        dINSERT
+        OnlyInsertUpdate
+        InsertUpdateWithHistory
+        updateRs
+        newRow
+        NewDataUpdate
+        InsUpdtLedAc
+        InsertDB
+        Update_Record
+        EnumEditMode
+        cdAddMode
+        duInsert
+        schnew
+        schedit
+        UpdateMode_Add
+        RecordAuthorisation
+        ConIfNotExistsInsert
+        ConIfNotExistsUpdate
+        vbAdd
+        vbEdit
+        eInsertMode
+        eUpdateMode
+        Insert_Renamed
+        AddModeEnum
+        Inserted
+        duEnumAdd
+        giDataInsertMode
+        giDataAuthorise
+        Autherised
+        InsertUpdate_SucessiveTransaction
+        ModeAddOnly
+        ModeAddNew
+        TransactionAdd
+        adModeAdd
+        enuAddNew
+        NewEnrty
+        dUpdateMode
+        dataModify
+        Edit_Mode
+        AuthorisationMode
+        Updatation
+        INSERTUPDATE_DELAYEDPOSTING
+        enuNewDataMode
+        enmAddNew
+        RECORD_ADD
+        iCBS_FuncDelete
+        gAdd
+        dNewMode
+        dEditMode
+        msqAddLockerHistory
+        AddDataMode
+        Edited
+        duInsertUpdate
+        Insert_Only
+        enuDuplicateData
+        InsertionMode
+        enuDataAdd
+        enuDataUpdate
+        CurrentData
+        Data_Insert
+        AddOnly
+        NewMode
+        DataAdd
+        Add_dm
+        i_AddRecord
+        i_ModifyRecord
+        Customize
+        NewRec
+        FlagMod
+        ModifyCustLimitType
+        enInsert
+        Validate
+        FreshInsert
+        InsertNewRec
+        RecordAdd
+        csAdd
+        UPD_Add
+        UPD_Ed
+        Write
+        dupdAdd
+        UpdateMode_Edit
+        DataUpdate_ADD
+        DataUpdate_EDIT
+        Insert_1
+        CorrectionMode
+        InsertNewRecord
+        dModify
+        eInsertDataMode
+        eUpdateDataMode
+        InsertUpdates
+        DeleteOldRecord
+        eAddNew
+        ModeUpdate
+        ModeNormal
+        Immediate
+        mdlNEWMode
+        mdlEditMode
+        enuUpdateData
+        DeleteData
+        ModeAdd
+        dDATAADD
+        dDATAMODIFY
+        eDataAdd
+        DataUpdate
+        ePass
+        eModify
+        StandingInstruction
+        cbsInsert
+        EnumModeInsert
+        EnumModeUpdate
+        mtUpdate
+        mtInsert
+        cbsUpdate
+        giDataModeInsert
+        giDataModeUpdate
+        mdAddNew
+        daAddnew
+        mdUpdateRecord
+        mdNewRecord
+        enuAdd
+        enuAppend
+        iInsert
+        AuthoriseRecord
+        UpdateTable
+        InsertTable
+        AuthoriseData
+        InsertType
+        UpdateType
+        clsEdit
+        clsAdd
+        enmUAddNew
+        ADFUpdateMode
+        ADFAddMode
+        dAddNew
+        uCorrection
+        cNew
+        Complete
+        LogChanges
+        updInsert
+        conAdd
+        UpdateValuesAfterNarration
+        heInsert
+        heUpdate
+        i
+        UpdateMaster
+        NewInsert
+        Initial_Data_Entry
+        AddRecord
+        EntryAuthorisation
+        DataUpdate_Update
+        DataUpdate_Insert
+    End Enum
+
+    Public Enum DDStatusEnum
+        Cancelled
+        Issued
+    End Enum
+
+    Public Enum DeathEnum
+        Death_for_Account_Holder
+    End Enum
+
+    Public Enum DebitInterestCategory
+        Monthly
+        Quaterly
+    End Enum
+
+    Public Enum DefaultValues
+        Zero
+    End Enum
+
+    Public Enum DeleteSourceEnum
+        Reject
+        CASHIER_CONS_REJECTION
+        DailyTrnReject
+        AuthorisationScreen
+        VoucherEntryScreenAfterTokenRelease
+        ForceDelete
+        InvalidTransaction
+        DuplicateTransaction
+    End Enum
+
+    Public Enum DenominationFlagEnum
+        NotMatched
+        AllNotNeeded
+        eWithoutDenomination
+    End Enum
+
+    Public Enum DenominationStatusEnum
+        NONDONE_DENO
+        None
+    End Enum
+
+    Public Enum DepositClosureENum
+        dpsTDClosed
+    End Enum
+
+    Public Enum DepositInterestFrequencyEnum
+        Monthly
+        NotApplicable
+        Quarterly
+        HalfYearly
+        Yearly
+    End Enum
+
+    Public Enum DepositMastStatusEnum
+        Rejected
+    End Enum
+
+    Public Enum DepositStatusEnum
+        Matured
+        PreMatured
+        Paid
+        Closed
+    End Enum
+
+    Public Enum DepositTypeEnum
+        Cancelled
+    End Enum
+
+    Public Enum DETransactionAuthorisationEnum
+        getTrnAuthorisationAllowed
+    End Enum
+
+    Public Enum DETransactionNatureEnum
+        geTrnNatureDr
+        geTrnNatureCr
+    End Enum
+
+    Public Enum DETransactionTypeEnum
+        getTrnTypeTransfer
+    End Enum
+
+    Public Enum DraftLostStatus
+        DraftLost
+        Reversed
+    End Enum
+
+    Public Enum DrawnAccountTypeEnum
+        IWDClg
+    End Enum
+
+    Public Enum DrCrEnum
+        drTransaction
+        crTransaction
+    End Enum
+
+    Public Enum DrCrIndicators
+        Debit
+        Credit
+    End Enum
+
+    Public Enum DupInstrStatusEnum
+        Cancel
+        Issued
+        Paid
+        Stopped
+    End Enum
+
+    Public Enum ECSEnumMstType
+        ECSCredit
+        ECSDebit
+    End Enum
+
+    Public Enum eDeliveryChannels
+        DelChnlATM
+    End Enum
+
+    Public Enum eDeliveryChnlOpts
+        TRN2GROUP
+        TRN2OTHER
+        TRN2UTILITY
+        TRN2GOVT
+        TRN2RD
+        TRN2FD
+        TDINTTRANSFER
+        TDRENEW
+        DDISSUE
+        LOCKERRENT
+        STOPPAYMENT
+        CHQISSUE
+        PARTYSTMT
+        FILEDOWNLOAD
+        FILEUPLOAD
+        AGENDA1
+        AGENDA2
+        AGENDA3
+        AGENDA4
+        AGENDA5
+        AGENDA6
+        AGENDA7
+        OptBLRights
+        OptPartyStmtTrx
+        OptStopPayment
+        OptIntPayment
+    End Enum
+
+    Public Enum eGuaranteeStatus
+        Retired
+        eExpired
+        eChange
+        eIssue
+        eInvoke
+        eSuspense
+        eRevoke
+        Reject
+        Extend
+        Issued
+        Amended
+        Extended
+        Cancelled
+        Revoked
+        Invoked
+    End Enum
+
+    Public Enum EnBaseType
+        BaseTypeCommercial
+    End Enum
+
+    Public Enum EnBillCollBaseType
+        Sale
+        Purchase
+    End Enum
+
+    Public Enum EnBillCollectionStatus
+        Initial
+        Verified
+        Discount
+        Purchase
+        PurchaseEntry
+        Despatch
+        Receipt
+        ReceiptAuthorization
+        RealisedFully
+        RealiseAuthorization
+        ReSet
+        Cancellation
+        Modified
+    End Enum
+
+    Public Enum EnBillsModule
+        OCC
+        Cheque_Handling
+        OBDC
+        Remittance
+        ICCandIBC
+    End Enum
+
+    Public Enum enChqStationaryType
+        Cheque
+        FixedDepositReceipt
+        DD
+        PO
+    End Enum
+
+    Public Enum EnIBcOperationType
+        enuAuthorise
+        enuIBCRemittancePending
+        enuUnRemit
+        IbcInstrumentAcceptance
+        IbcIbcLodgement
+        IbcSupervisorAuthorisation
+        IbcDeleteSupervisorAuthorisation
+        IBcChequeReceived
+        IBcChequeReceivedAuth
+        IBcChequeRecDelAuth
+        IBcChequeRealised
+        IBcChequeReturned
+        IBcChequeCanceled
+        IBcChequeCancelledAuth
+        IBcChqDelAuth
+        IBcChequeRemitted
+        IBcChequeRemittedAuth
+        IBcReturn
+        IBcReturnAuth
+        IBcDeleteReturnAuth
+        IBcAcceptance
+        IBcDelChqRemit
+        BookingAuthorisation
+        RemitGenerate
+        RemitCancel
+        ChqRemittance
+        ChqRemittanceAuth
+        RemitEntry
+        ChqReceived
+        ChqreceivedAuth
+        RemittAuth
+        BookingModify
+        BillCancel
+        ChequeReturnReq
+        BillReject
+        BillCancelAuth
+        BookingEntry
+        IBcReal
+        IBcRealPost
+        Post
+        IBCRemove
+        AuthorisationOfIBC
+        ChequeReceived
+        ChequeRealisation
+        ChequeRealisationReject
+        ChequeReceivedAuthorisation
+        ChequeRealisedAuthorisation
+        ChequeRemit
+    End Enum
+
+    Public Enum EnICCOperationType
+        Interbank_Return
+        enuAuthorise
+        enuIccRemmittancePending
+        enuICCUnMarkRemitt
+        ICCBooking
+        ICCBookingAuthorise
+        ICCCancelled
+        ReceiveEntry
+        ReceiveAuthorise
+        ReaziliseEntry
+        ReaziliseAuthorise
+        ICCRemittanceEntry
+        ICCRemittanceAuthorise
+        ICCReturnEntry
+        ICCReturnAuthorise
+        ICCRemittanceCancel
+        ICCCanceledEntry
+        ICCCanceledAuthorise
+        ICCCancelDelete
+        IccDishonored
+        ICC_OP_ICCRemit
+        ClearingPost
+        UpdateICCReturn
+        AuhorisePayment
+        AuthoriseReceive
+        AuthoriseRemit
+        Pay
+        Receive
+        ICCRealization
+        Remit
+    End Enum
+
+    Public Enum EnIsDespatched
+        Yes
+    End Enum
+
+    Public Enum EnIsDiscounted
+        Yes
+    End Enum
+
+    Public Enum EnIsPurchased
+        Yes
+    End Enum
+
+    Public Enum EnIsRealiseAuthorised
+        Yes
+    End Enum
+
+    Public Enum EnLocationType
+        NPC
+    End Enum
+
+    Public Enum EnOBCOperationType
+        OBCNew
+        OBCChangeReal
+        OBCSale
+        OBSForciblyDue
+        Receive
+        EnRecOBC
+        EN_UN_RECEIVE
+        EN_RE_AUTHORISE
+        EnAuthOBC
+        EnReturnOBC
+        EN_REVERT_RECEIVE
+        OBCReceiveRevoke
+        Insert
+        Recovery
+        Verfication
+        Reset
+        DiscountAuth
+        ResetAuth
+        Purchase
+        PurchaseRest
+        PurchaseAuth
+        PurchaseRes
+        Despatch
+        Receipt
+        ReceiveAuth
+        Realise
+        RealiseAuth
+        Reminder
+        Cancellation
+        CancelAuth
+        DueDateChange
+        ModifyBill
+        EnOBCOperationType_Transfer
+        EnOBCOperationType_EditingOBC
+        EnOBCOperationType_Purchase_Modify
+        EnOBCOperationType_Purchase
+        EnOBCOperationType_Discount
+        EnOBCOperationType_Cancel
+        EnOBCOperationType_Purchase_Authorisation
+        EnOBCOperationType_Discount_Authorisation
+        EnOBCOperationType_Receipt
+        EnOBCOperationType_ChangeDueDate_Revert
+        EnOBCOperationType_ChangeDueDate_Authorisation
+        EnOBCOperationType_Duedate_Change
+        EnOBCOperationType_Finacing_Authorisation
+        EnOBCOperationtype_sendToCollection
+        EnOBCOperationtype_Finacing
+        EnOBCOperationType_Realisation
+        UpdateChangeDueDate
+        AuthorizeChangeDueDate
+        ChangeDueDate
+        Purchasing
+        Entry
+        AllList
+        AuthorisePurchase
+        AuthoriseDiscounting
+        AuthorisedReceive
+        DiscountedList
+        MarkDiscountList
+        MarkReturnedList
+        AuhPurchaseList
+        AuthoriseDiscountlist
+        AuthoriseReceiveList
+        AuthoriseRealiseList
+        AuthoriseDespatchList
+        AuthoriseSettlementList
+    End Enum
+
+    Public Enum EnOCCOBCBaseType
+        BaseTypeProduceLimit
+        BaseTypeCirculateLimit
+        Bill
+        Cheque
+        PayOrder_DemandDraft
+        enIntReceivable
+        None
+        BP
+        BD
+        OCC
+        Batch
+        Purchase
+    End Enum
+
+    Public Enum EnOCCOperationType
+        SetCPStatus
+        SetAcno
+        AmendOCC
+        DeleteOCC
+        Purchase_DiscountOCCAuthorisation
+        PurchaseDiscountOCCAuthorise
+        Dispatch
+        ReceiveOCC
+        ReceiveOCCAuthorisation
+        LostOCC
+        MarkAsReturned
+        SetCPDueDt
+        SetDueDateAuthorisation
+        SetDueDateRejection
+        Purchase_DiscountOCC
+        Payment
+        AdjustFull
+        Purchase
+        enmSend
+        enmReauthRealise
+        enmReceive
+        enmReauthReceive
+        enmPurchase
+        enmReauthPurchase
+        Receive
+        EnRecOcc
+        EN_UN_RECEIVE
+        EN_RE_AUTHORISE
+        EnAuthOcc
+        EnReturnOcc
+        OCCReceiveRevoke
+        Normal
+        AddNew
+        Authorisation
+        ReceiveAuthorisation
+        DueDateChange
+        BankGuarantee
+        OCCAdd
+        PurchaseOpenDeposit
+        DirectRealise
+        EntryAuthoris
+        AuthoriseDelete
+        ReceiveAuthorisDelete
+        PurShaserAuthoris
+        Despatch
+        Receiving
+        ReceiveAuthoris
+        Realisation
+    End Enum
+
+    Public Enum EnOCCType
+        BankersCheque
+        BillToCollect
+        BillOnCollection
+    End Enum
+
+    Public Enum EnPurchaseAuthorised
+        Yes
+    End Enum
+
+    Public Enum EnSendToSelfBranch
+        No
+    End Enum
+
+    Public Enum enThumbEntryType
+        enSignatory
+        enCustomer
+        enUserLogin
+    End Enum
+
+    Public Enum ENUM_BANKNATURE
+        Investment
+        Bank_Union_Cooporative
+        Bank_Commercial
+        BankGroup
+        Bank_Union_Cooperative_Multiplic
+    End Enum
+
+    Public Enum EnumAccountsLedgerBaseType
+        GLPL
+        RDAccount
+    End Enum
+
+    Public Enum EnumAgClgIntProcess
+        Completed
+    End Enum
+
+    Public Enum enumBankCodes
+        BKRDCC
+    End Enum
+
+    Public Enum EnumBankNature
+        CoOpBank
+        UrbanCoopBank
+        MultiCurrency
+        FINO
+        Petroleum
+    End Enum
+
+    Public Enum EnumBaseAcTypes
+        CashCredit
+    End Enum
+
+    Public Enum enumChargeReason
+        chargeRsn_DailyDeposit_Payment_Commission
+    End Enum
+
+    Public Enum EnumChargesProcess
+        Completed
+    End Enum
+
+    Public Enum EnumClearingTypes
+        Normal
+        Second
+        HighValue
+        Instrument
+        Special
+        Returned
+    End Enum
+
+    Public Enum EnumCrDr
+        Cr
+    End Enum
+
+    Public Enum EnumCreditDebit
+        Credit
+        Debit
+    End Enum
+
+    Public Enum EnumCrIntProcess
+        Completed
+    End Enum
+
+    Public Enum EnumDrIntProcess
+        Completed
+    End Enum
+
+    Public Enum EnumEntity
+        Yes
+    End Enum
+
+    Public Enum EnumErrorLogType
+        ErrorLog
+    End Enum
+
+    Public Enum EnumExistOrDuplicate
+        enmDuplicate
+        DUPLICATECHECK
+    End Enum
+
+    Public Enum EnumGeneralDB
+        Yes
+    End Enum
+
+    Public Enum EnumGeneralDetProccess
+        Completed
+    End Enum
+
+    Public Enum EnumInt_Compound_Indicator
+        Compound
+    End Enum
+
+    Public Enum EnumInterestFreq
+        Monthly
+        Quarterly
+        HalfYearly
+        Yearly
+        Daily
+        Weekly
+        Fortnightly
+    End Enum
+
+    Public Enum EnumInterestIndicator
+        eCummulative
+    End Enum
+
+    Public Enum EnumJointProcess
+        Completed
+    End Enum
+
+    Public Enum EnumLimitSecProcess
+        Completed
+    End Enum
+
+    Public Enum EnumModuleIDS
+        m_DayEndSweepmgmnt
+    End Enum
+
+    Public Enum EnumNomineesProcess
+        Completed
+    End Enum
+
+    Public Enum EnumOperationMode
+        Singly
+    End Enum
+
+    Public Enum EnumPenalIntCalcProcess
+        Completed
+    End Enum
+
+    Public Enum EnumPenalIntProcess
+        Completed
+    End Enum
+
+    Public Enum EnumPowerofAttProcess
+        Completed
+    End Enum
+
+    Public Enum EnumProcessOver
+        Completed
+    End Enum
+
+    Public Enum enumProducts
+        LoanChargesReceivable
+        LoanPreCloserLegalCharges
+    End Enum
+
+    Public Enum EnumRemarksProcess
+        Completed
+    End Enum
+
+    Public Enum enumRep
+        enumPEPRegister
+        enumPEPRegisterBMA
+        enumAboveMonthlyIncome
+    End Enum
+
+    Public Enum EnumReportId
+        OBC_REGISTER_BOOK_COLLECTION
+        OBC_REGISTER_BOOK_DESPATCH
+        OBC_REGISTER_BOOK_RECEIPT
+        OBC_REGISTER_BOOK_REALISE
+        OBC_BOOK_REGISTER
+    End Enum
+
+    Public Enum enumReportName
+        BranchWiseDABandCashOnHand
+        DailyDepositPositionBMA
+    End Enum
+
+    Public Enum EnumReports
+        NewAccountOpeningHD
+        CashierwiseSummaryScroll
+        REJECTION_REASON_REPORT
+        RETIRE_EMPLOYEE_AC_LIST
+    End Enum
+
+    Public Enum EnumSignatoriesProcess
+        Completed
+    End Enum
+
+    Public Enum enumStatus
+        statusDeleted
+        statusGood
+    End Enum
+
+    Public Enum EnumTDInterestReference
+        ePerTDPerIntDate
+    End Enum
+
+    Public Enum EnumTranBank
+        jB
+    End Enum
+
+    Public Enum EnumTransactionFromType
+        CABC_COMMISSION
+    End Enum
+
+    Public Enum EnumTransactionType
+        Deposits
+        TransferCr
+        Int7Effect
+    End Enum
+
+    Public Enum EnumTransProcess
+        Cheque
+    End Enum
+
+    Public Enum EnumTranType
+        Contra
+    End Enum
+
+    Public Enum EnumTrnType
+        Debit
+        Credit
+    End Enum
+
+    Public Enum EnumUserTransactions
+        RecurringDepositMapping
+    End Enum
+
+    Public Enum EnumVoucherStatus
+        DD_PAY_VOUCHER
+        MT_PAY_VOUCHER
+        TT_PAY_VOUCHER
+        DD_FULL_STP
+        DD_FULL_LOST
+    End Enum
+
+    Public Enum EnumVoucherTypes
+        Cash
+    End Enum
+
+    Public Enum EnumYesNo
+        Yes
+    End Enum
+
+    Public Enum eRequestID
+        Maruti_Vehicle_Loan
+        Maruti_Automobile_Loan
+        Dealer_OEM_Solutions
+        Customer_Grievance
+        Open_New_Account
+        Home_Loan
+        Personal_Loan
+        Magnus
+        Magnus_Ultima
+        Add_Comfort_Loan
+        Credit_Card
+    End Enum
+
+    Public Enum eStatementFormat
+        Summary
+    End Enum
+
+    Public Enum eSupplimentryOpt
+        Debit
+        Credit
+        Both
+        CR
+        DR
+        CrAndDr
+        DebitSupplimentry
+        CreditSupplimentry
+        DebitOnly
+        CreditOnly
+        CashCrdr
+        CompensationCrdr
+        CrdrBoth
+    End Enum
+
+    Public Enum ExtConvRenIndEnum
+        FDConversion
+    End Enum
+
+    Public Enum FDCummEnum
+        NonCummulative
+    End Enum
+
+    Public Enum FDExtensionEnum
+        DueDateChangeExtension
+        ExtensionAutoTransferAcNo
+    End Enum
+
+    Public Enum FDIntFreqEnum
+        Monthly
+        Quarterly
+        HalfYearly
+        Yearly
+    End Enum
+
+    Public Enum FDIntIndEnum
+        Cummulative
+        NonCumulative
+    End Enum
+
+    Public Enum FDVoucherTypeEnum
+        Locker
+        FDAdvance
+        FDClosure
+        FDExchange
+        FDDeposit
+        FDMatureClosure
+        FDPreMatureClosure
+        FDRenewal
+        FDNomination
+        FDSplit
+        FDOrdinaryPre
+        FDFinYearClosure
+        JointActChange
+    End Enum
+
+    Public Enum FiguresIn
+        Thousands
+        Millions
+    End Enum
+
+    Public Enum FileControlResultCode
+        ValidationParameterProblem
+        VirusFound
+        ExtensionChangeFound
+        SizeExceddFound
+        DuplicateFileFound
+        NoRealseFound
+        AntiVirusInstallationProblem
+    End Enum
+
+    Public Enum FileStatusEnum
+        pending
+    End Enum
+
+    Public Enum FirstLastEntryBooleanEn
+        Allowed
+    End Enum
+
+    Public Enum FIUserType
+        DailyDepositAgent
+        iNormalUser
+        iBankUser
+        iFranchisedUser
+        iDailyDepositAgent
+        iHRAdminUser
+        cFIUser
+    End Enum
+
+    Public Enum FlagStatus
+        Authorised
+        Rejected
+    End Enum
+
+    Public Enum FriTransIndicatorEnum
+        FriTransIndicator_SuppVchr
+    End Enum
+
+    Public Enum FundsTrfTransEnum
+        IsFundTrfTransaction
+        NotFundTrfTransaction
+    End Enum
+
+    Public Enum GeneralStatusEnum
+        Yes
+        No
+    End Enum
+
+    Public Enum gEnumBankingNature
+        RBI_CBS
+    End Enum
+
+    Public Enum GetRecordConditionEnum
+        Unauthorised
+        gRecEquals
+        gRecLE
+        GetRecord_ForUpdate
+        enmAll
+        enmFromFirst
+        None
+        Active
+        GetSchemeRecord
+        whereAcType
+        eAllScheme
+        eOPEN_AGENT
+        ForEdit
+        GetPrimaryKeyValue
+        ByName
+        ConFetch
+        NoBoDateCheck
+        vbBySanctionAuthority
+        ForEqual
+        GreaterOrEqual
+        Model
+        byExactValue
+        byValue
+        PrematureDeposit
+        All
+        NotAuthorised
+        All_Records
+        Only_Deleted_Records
+        Except_Deleted_Records
+        Only_Authorised
+        Only_UnAuthorised
+        AuthorizedRecord
+        UnAuthorizedRecord
+        AllRecord
+        rtAuthorised
+        rtUNAuthorised
+        rtAlteredAndUNAuthorised
+        rtAuthoisedAndUNAuthorised
+        NonAuthorised
+        Authorised
+        CheckAuthorised
+        New_OR_NotAuthorised
+        Deleted
+        RecordAll
+        RecordModified
+        RecordUnAuthorised
+        RecordDeleted
+        RecordAuthorised
+    End Enum
+
+    Public Enum GetRecordReasonEnum
+        gRrFill
+        gRrAuthorisation
+        gRrAuthDelete
+        gRrUnAuthDelete
+        gRrAuthPass
+        gRrAuthReject
+        GetRecord_Other
+        GetRecord_CalledByUpdate
+        GetRecord_CalledForApprove
+        GetRecord_CalledForReject
+        GetRecord_CalledForAuthorisedCheck
+        GetRecord_CalledForAuthorisedEdit
+        enmForDetails
+        enmForAgentCom
+        None
+        ForViewing
+        ForView
+        eViewScheme
+        eAuthorise
+        BusinessReason
+        ForUpdate
+        VoucherTypeNotInBGCCharge
+        ConForEdit
+        OtherPurpose
+        vbForCharge
+        ForDescription
+        GetForAdd
+        GetForModify
+        GetForDelete
+        GetForAuthorise
+        GetForDisplay
+        GetForCorrection
+        GetRecordForDataModification
+        NonCustomerID
+        NotAuthorised
+        Authorised
+        Modified
+        New_
+    End Enum
+
+    Public Enum GLAccountNatureEnum
+        Liability
+    End Enum
+
+    Public Enum GLPLAccountNatureEnum
+        Asset
+        gDraftsPOs
+        gDDPOs
+        gGovernmentDues
+        gUtilityPayments
+        None
+        Liability
+        CashClearingAccount
+        TransferClearingAccount
+        pnAccountPayableGL
+        GLPayable
+        GLReceivalbe
+    End Enum
+
+    Public Enum GLRPSELECTTYPE
+        SELALL
+        SELOVERDUE
+        SELVALUEDATE
+        SELWITHOUT
+    End Enum
+
+    Public Enum GLTransactionOpCodeEnum
+        SBReturn
+        SBPostage
+    End Enum
+
+    Public Enum GLTypesEnum
+        ggLiability
+        Controlling
+        Recovery
+    End Enum
+
+    Public Enum GPRSFunctionId
+        NONE
+        FUNDSTRANSFER
+    End Enum
+
+    Public Enum GuaranteeMarginEnum
+        Increase
+    End Enum
+
+    Public Enum HolidayInterestEnum
+        YES
+    End Enum
+
+    Public Enum HolidayTypeEnum
+        RTGSNEFTHoliday_3
+        RTGSHoliday_1
+        NEFTHoliday_2
+    End Enum
+
+    Public Enum IBAllowedEnum
+        No
+    End Enum
+
+    Public Enum IBcChequeBy
+        CashClearing
+    End Enum
+
+    Public Enum IBCStatusEnum
+        Dishonoured
+        Transfer
+        Accepted
+        Cancelled
+        Remitted
+    End Enum
+
+    Public Enum IBITOrgRespEnum
+        FundReceivedOrg
+        FundTransferredOrg
+        FundReceivedResp
+        FundTransferredResp
+        IBTransCr
+        IBTransDr
+        iorIBITResp
+        iorIBITOrg
+        Response_Cr_Local
+        Response_Dr_Local
+        Respond_HO_Cr_Adjustment_Own_Book
+        Issue_Dr_Local
+        Issue_Cr_Local
+        Response_Cr_Ref_Branch
+        Response_Dr_Ref_Branch
+        heOriginating
+        heResponding
+        heRespondingComm
+        heOriginatingComm
+        enuPaying
+        enuTransfer
+        IBITOrgCreditor
+        IBITOrgDebtor
+        IBITRespCreditor
+        IBITRespDebtor
+        AuthoRespCreditor
+        AuthoRespDebtor
+    End Enum
+
+    Public Enum iCBSReportEnum
+        BalBookGrpSubGrp
+        StatmentListMultiBalGroupNPA
+        saccountbalshort
+    End Enum
+
+    Public Enum ICCRemittanceOperationType
+        enuICCRemAuthorise
+        enuICCRemAdd
+        enuRevoke
+    End Enum
+
+    Public Enum IncomeLekageModuleEnum
+        ChequeBookModule
+    End Enum
+
+    Public Enum Ind7TypeEnum
+        Charges
+        Interest
+        Penal
+    End Enum
+
+    Public Enum InstallmentTypeEnum
+        EqualInstallment
+        Varying
+        EQUATED_PRINCIPAL_AMOUNT
+    End Enum
+
+    Public Enum InstitutionTypeEnum
+        Corporate
+    End Enum
+
+    Public Enum InstrumentTypeEnum
+        Cheque
+        DemandDrafts
+    End Enum
+
+    Public Enum InterestAfterMaturityEnum
+        YES
+    End Enum
+
+    Public Enum InterestApplicableEnum
+        Yes
+        AsComputeObjAccIntSub
+    End Enum
+
+    Public Enum InterestCalcIndicatorEnum
+        No_Interest
+        Interest_Calc_As_Per_Rule
+    End Enum
+
+    Public Enum InterestComputationEnum
+        Simple
+        Compound
+    End Enum
+
+    Public Enum InterestFrequencyType
+        NotSet
+        Monthly
+        Quarterly
+        HalfYearly
+        Yearly
+        AtMaturity
+    End Enum
+
+    Public Enum InterestIndEnum
+        Recovery
+    End Enum
+
+    Public Enum InterestIndicatorEnums
+        Credit7Interest
+    End Enum
+
+    Public Enum InterestRateTypeEnum
+        DrawingPowerHistoric
+        FDInterest
+        Debitinterest
+        Against_Clearing
+        DEBIT
+        Credit
+        PenalInterest
+        LoanAgainstClg
+        AccountOperative
+        AccountDebitRate
+        DISBURSEMENTSCHEDULE
+        ThresholdInterest
+        PenalPLRRate
+        PLRType
+        LoanUpToDateRates
+        CreditInterestRate
+        DebitInterestRate
+        SavingsInterestRate
+        InterestRate
+        TermDepositRate
+        IntRateLoan
+        DepositPosting
+        Rates_All
+        Rates_Deposit
+        Rates_Interest
+        Rates_AgCLG
+        Rates_Penal
+        Rates_IOCrRate
+        Com
+        Daily
+    End Enum
+
+    Public Enum InterestTransEnum
+        InterestReceivable
+    End Enum
+
+    Public Enum IntIndDrEnum
+        SimpleInterest
+    End Enum
+
+    Public Enum IntMatDistributionEnum
+        Interest
+        Maturity
+    End Enum
+
+    Public Enum IntOnEMIBasisEnum
+        EMISlabBased
+    End Enum
+
+    Public Enum IntOnPartyQtr
+        Yes
+    End Enum
+
+    Public Enum IntRefEnum
+        FromDayMonthYear
+    End Enum
+
+    Public Enum IsAuthorised
+        Yes
+    End Enum
+
+    Public Enum IsAuthorisedFlag
+        IsAuthorised
+    End Enum
+
+    Public Enum IsBlackListed
+        Marked
+        Active
+    End Enum
+
+    Public Enum IsBorrowerTypeEnum
+        Borrower
+    End Enum
+
+    Public Enum IsCustActive
+        Deleted
+    End Enum
+
+    Public Enum IWCL_ReturnChgTransTypeEnum
+        IWCL_RtnChargesMark
+    End Enum
+
+    Public Enum JoinCondEnum
+        JCOr
+    End Enum
+
+    Public Enum LC_Module_Type
+        Amendment
+        Cancellation
+        Retirement
+        LC
+        LG
+        Custom
+        AmdBook
+        CanBook
+        RetBook
+        LC_Account_Open
+        LC_Amendment
+        LC_Cancellation
+        Open
+        Ammendment
+        Payment
+    End Enum
+
+    Public Enum LiberalFlexibleEnum
+        YES
+    End Enum
+
+    Public Enum LienEnum
+        Renewal
+    End Enum
+
+    Public Enum LimitAccessEnum
+        intReverseLimit
+        Closer
+        Sanc
+        DrawingPower
+        StockValue
+    End Enum
+
+    Public Enum LimitListForEnum
+        NotSet
+        LoanLimit
+        OverDraftLimit
+        Amount_Insert_DrawingPwr_Modify
+        WithDocDate_ChgReg
+    End Enum
+
+    Public Enum LimitNatureEnum
+        SecurityBase
+    End Enum
+
+    Public Enum LimitsStatusEnum
+        EnumLimit_Pending
+    End Enum
+
+    Public Enum LimitsTypeEnum
+        RenewableLimitType
+    End Enum
+
+    Public Enum LimitTypeEnum
+        Fund_Based
+    End Enum
+
+    Public Enum LoanAccountStatusEnum
+        Rejected
+    End Enum
+
+    Public Enum LoanInstallmentStatusEnum
+        NoPaymentYet
+    End Enum
+
+    Public Enum LoanInstallmentType
+        NewBajaj
+        EMI
+    End Enum
+
+    Public Enum LoanInstallmentTypeEnum
+        EMI
+        Multiple
+    End Enum
+
+    Public Enum LoanInstalmentTypeEnum
+        Arrears
+    End Enum
+
+    Public Enum LoanPurpose
+        Home
+    End Enum
+
+    Public Enum LoanRepayWithBreakup
+        On_clear_balance
+        On_All_dues
+    End Enum
+
+    Public Enum LoanReport
+        PaidInstallments
+        UnPaidInstallments
+    End Enum
+
+    Public Enum LoanTypeEnum
+        SOFT_LOAN
+        CC_ACCOUNT
+        HP_LOAN
+        SimpleInterest
+        EMI
+        LoanAdvance
+        LoanClosure
+        LoanPayment
+        LoanSuspension
+        LoanInterestPayment
+        LoanSuspCreditInt
+        LoanSuspInterestPayment
+        LoanChargesCollection
+    End Enum
+
+    Public Enum LoginEnum
+        SystemLogin
+    End Enum
+
+    Public Enum LoginStatusEnum
+        cInvalidLoggInAttempt
+        cUserInDifferentBranch
+        cUnauthorised
+        cUserDisabled
+        cIncorrectPassword
+        cMultipleLoginNotAllowed
+        cPasswdTimeOver
+        cSuccess
+    End Enum
+
+    Public Enum LotStatusEnum
+        LotReversed
+    End Enum
+
+    Public Enum MaintainanceModeEnum
+        No
+    End Enum
+
+    Public Enum MainVoucherTakenFromEnum
+        vtRenewalProcess
+        vtRenewalPRocessDateRange
+    End Enum
+
+    Public Enum MakerCheckerEnum
+        Checker
+        Rejected
+    End Enum
+
+    Public Enum Misc
+        Renewed
+    End Enum
+
+    Public Enum ModifyingEnum
+        AccountGeneralDetails
+        AccountJointNames
+        AccountNominees
+        AccountSignatories
+        AccountRemarks
+        AccountPowerOfAttornery
+        AccountSureties
+        AccountLinkOpcls
+        AccountStatisticalCodes
+        AdhocCorrection
+        DormantInBulk
+        RegularInBulk
+        RemovePermanentLienInBulk
+        ModifyInterestDetails
+        ModifyRateInBulk
+        ModifyRateCode
+        ModifyOpClsRateCode
+        LoanDetails
+        LoanDueDateChange
+        DisbursementSchedule
+        AccountModificationDailyDeposit
+        DailyDepositCorrection
+    End Enum
+
+    Public Enum ModuleIDEnum
+        atClearBalance
+        CommonModule
+    End Enum
+
+    Public Enum Modules
+        ChequeBook
+    End Enum
+
+    Public Enum ModuleStatusEnum
+        Authorised
+        Rejected
+    End Enum
+
+    Public Enum ModuleTypeEnum
+        GetRecord
+        Minor
+    End Enum
+
+    Public Enum ModuleTypesEnum
+        POFC
+        Advance
+        Voucher
+        BaseGLTrn
+        BaseLoanPay
+        TransferVoucherForLoanDueSilentInt
+        DailyTrn
+        Vouchers
+        Remittance
+        Deposit
+        Head_Office
+        CIF
+        bDDIssueO
+        DayEnd_PL_Init_HO_Branch
+        DayEnd_Draft_GL_Init_HO_Branch
+        Transfer
+        DailyTransactions
+        ClamasTransactions
+        GLTransactions
+        OthersModule
+        HeadCasher
+        Cashier
+        TRANSACTIONMODULE
+        CASHIERMODULE
+        Payorder
+        DemandDraft
+        Loans
+        mtCharges
+        NotSet
+        CHequeTransaction
+        PostageCharges
+        Clearing
+        InwardClearingModule
+        SBModule
+        ConvClearingModule
+        ICBInwardTransfer
+        ICBOutwardTransfer
+        OCCOBCReceive
+        ClearingReturn
+        ClearingModule
+        Cash
+        Investment
+        CommemoriveSales
+        mtCommemorative
+        Commemo
+        MT_COMMEMO_STOCK_RETURN
+        enmDaily
+        enmDDFI
+        OtherThanTransactions
+        Teller
+        Transaction
+        PayOrderSale
+        RemittanceModule
+        AccountsEntry
+        CashDepositVoucher
+        CreditTransfer
+        ChequeDebit
+        POSv1_System_CashPayment
+        POSInstrument
+        CashPayment
+        CashWithDraw
+        OtherPayment
+        UserExit
+        HeadOfficeTransactionEntry
+        Utility
+        ChequePayment
+        FundTransfer
+        LoanAmountDisbursement
+        LoanInstallmentCollection
+        ForeignInwardRemittance
+        ForeignOutwardRemittance
+        ForeignCurrencyPurchase
+        ForeignCurrencySale
+        EBankingFundTransfer
+        CardSettlementVoucher
+        ServiceBranchTransactions
+        ForReissue
+        SripurTransfer
+        DDPayment
+        TRN
+        TRNC
+        MODULE_GL
+        ATM
+        BC
+        BB
+        Ledger
+        BatchEntry
+        HeadOfficeUpdate
+        Accounting
+        NDCClearing
+        NDCTransfer
+        FundsSweeping
+        CGTMSE
+        CGTMSEClaim
+        REV_REV_AGST_TEMP
+        ADMIN_EXP
+        TERM_LOANS
+        Transactions
+        Dr_Charges
+        Other_Payment
+        TDS
+        BankAccount
+        eOtherPayments
+        eWITHHOLDING_TAX
+        Loan
+        frmSNT
+        frmMC
+        frmPSB
+        frmTELL
+        CashPay_DemandLoan
+        CashReceipt_DemandLoan
+        CashSettlement_DayEnd
+        TransferSettlement_DayEnd
+        FAToA_c
+        H2H_TRANSACTIONS
+        Advances
+        ODBC
+        TBA
+        HO_DataEntry
+        GSS
+        CashModule
+        CPCSModule
+        ECSTransationModule
+        Branch
+        TermDepositModule
+        RDIntOrAgentComm
+        SixPracticeModule
+        BatchPosting
+        BankToBranchRemittance
+        BranchToBankRemittance
+        None
+        BrReceipts
+        BrPayments
+        DayEndProcess
+        Agriculture
+        CashDepNonHo
+        IdaDeposits
+        GovtTrn
+        HoModule
+        HoInterBranch
+        PencnSucss
+        ForexCharges
+        VikashVihar
+        ForeignExchange
+        ForexDeposited
+        ChequeInvestmentAccountOpen
+        Recurring
+        CurrencyExchange
+        RemittancePayment
+        STD
+        RTGS
+        NEFT
+        FILE_LOAD_TRN
+        ABBA_Trn
+        PIGMY_Trn
+        Funds_Transfer
+        Bulk_Transfer
+        Guarantee_Trn
+        sms_alerts
+        InwardReturn
+        DepositModule
+        LoanModule
+        motDailyTrans
+        Daily
+        gDailyModule
+        FDInterest
+        InterestProcessing
+        ScrollModules
+        Account
+        Chq_Ser
+        ClampBased
+        ModBegin
+        FD
+        TermDeposit
+        frmMDIMain
+        TermDeposits
+        DayEnd
+        DepositRecon
+        Savings
+        IntPayableForSaving
+        DepSys_Acc
+        NonCustomerVoucher
+        Upload
+        FriTransactions
+        Guarantee_Advances
+        ModGuarantee
+        BankGuarantee
+        Guarantee
+        BankGuaranteeModule
+        VTIBC
+        VTAccounts
+        CODayEnd
+        Interest
+        INB
+        LoanAccounts
+        Accounts
+        enmMTLoanPreCloser
+        ControlRoom
+        LoanSubsidy
+        eLocker
+        ClearingAdjustments
+        Locker
+        modLotMaster
+        NewDate
+        NPA
+        PopGenerated
+        enuHoForm
+        enAccounts
+        OBC
+        OCC
+        TakenFromOutwardClearing
+        PDCTransactions
+        RTGSOut_42
+        NEFTOut_93
+        RegionalOffice_FrontOffice
+        MoneyExchange
+        POBC
+        DDIssue
+        dtCashInstruments
+        SALARY
+        mstSI
+        eSICreationCharges
+        SI
+        StopPaymentChargesNReversalCharges
+        TellerVoucher
+        TDB
+        Clearing_Input
+        FdConversion
+        FixedDeposit
+        CTSClearing
+        frmCustomerTran
+        frmCustomerTrnConfirm
+        TrnWrittenOff
+        VAT
+        frmBGReceive
+        Commemorative
+        Local_Shroff_E_Bills
+        BillsClearing
+        enmCA
+        CBSModuleTypecsch
+        OutwardClearing
+        OutwardClearingFile
+        Receivable
+        DealWithBankAE
+        vbPigmy
+        scrollVoucherModule
+        SBA_DDI
+        ParallelEntry
+        ChequeNonRealised
+        enuCreditAdvices
+        enuICC
+        enuIBC
+        enuClearing
+        enuBills
+        LoansAndAdvances
+        NA
+        DailyTransaction
+        mdlTransaction
+        ChequeTransferwithoutCBS
+        HOST_CASH_Coupons_ICONS
+        ByCBS
+        ComputerisedInstallment
+        DayBegin
+        FinAccounting
+        LoanDisbursement
+        Inward
+        CodeDetails
+        LoanAccountTiny
+        RetailProducts
+        ModuleOtherPayment
+        ModuleTermDeposits
+        CBS_Transactions
+        ExchangeCounterModule
+        NEFT_Files
+        Other_Banks
+        O_Cash_Receipt
+        O_Cash_Payment
+        O_Cash
+        CoinTran
+        OtherServices
+        CPCSBills
+        Deposit_Transaction
+        Loan_Sevice_Charge
+        Daily_transfer
+        Sanchay_Transaction
+        Online_Transaction
+        ModuleRegistrar
+        AccountClose
+        gFoodCouponVoucher
+        gCashWithDrawal
+        gLoanDisburse
+        gPayOrderCancel
+        gDepositLoanLinking
+        gPrematureFDClosure
+        PAY_ORDER
+        ClearingVoucherWithUpdation
+        SBCA
+        CACASA
+        ManDelMultiAcFromTrial
+        ATMBox
+        CashWithdrawalAtPOS
+        ChargesRecovery
+        GeneralTransaction
+        InterbranchBatchTransfer
+        DepositMobilization
+        ATM_Withdrawal
+        ATMEJBAnk
+        BRANCH_BALANCING
+        mGLTrans
+        mChequeInstruments
+        FundsTransfer
+        IssueOfTickets
+        ChitLedger
+        MobileRecharge
+        Social_Security_Pension
+        ExcessRecovery
+        InterBranchATMCardsTrn
+        InterBankATMCardsTrn
+        CashIntransit
+        ZeroPostings
+        FIUser
+        InterBranchHoTrf
+        CorporateNetClub
+        NetBanking
+    End Enum
+
+    Public Enum myListOptions
+        bcoByCode
+        AllRecords
+        ListAll
+        ListCodeAndDescription
+        Normal
+        Active
+        All
+        CitywiseList
+        AsPerCode
+        Code
+        CodeAlphaCode
+        AllFields
+        mlstWithRights
+        Show_Both_Name_And_Code
+        Code_Branch_Name
+        Code_Only
+        All_Fields
+        omlCode
+        omlDescription
+        lsltCodeOnly
+        lsltCodeNarration
+        byCode
+        List_By_CustomerCode
+        eCodeOnly
+        eCodeandDescr
+        eAllFields
+        welranixCodes
+        Code_Description
+        Codes
+        CodesAndNames
+        Extended
+        ListCodeAndAcNoOnly
+        RCZ
+        ByDescr
+        Statics
+        TypeCodeOnly
+        TypeCodeName
+        mIntegerList
+        lstCodeAndDesc
+        LO_ForEditing
+        LO_ForPrinting
+        LO_ForCombo
+        listCodeOnly
+        listCodeName
+        ListINIDWise
+        ListDescrWithINID
+        ListLangId
+    End Enum
+
+    Public Enum NatureEnum
+        Revenue
+        Expenditure
+    End Enum
+
+    Public Enum OCCOBCIntPrd
+        IPLastDateofMonth
+        IPFirstDateofMonth
+        MaturityInt
+        Monthly
+        Quarterly
+        HalfYearly
+        enMonthly
+        enQuarterly
+        OCCOBCIntPrd_Monthly
+        OCCOBCIntPrd_Daily
+        OB_OneTime
+        OB_None
+        OnPurchaseMaturity
+        Monthly_Hal4monthly
+        Monthly_Qrt4monthly
+        OnAlreadyAdded
+        interestfromlastdate
+        IntPrdToBills
+    End Enum
+
+    Public Enum OccOBCRecBy
+        ClearingSettlement
+    End Enum
+
+    Public Enum OCCOBCReceipt
+        Received
+    End Enum
+
+    Public Enum OCCOBCReceiveBy
+        Collection
+        Clearing
+        ClearingNormal
+    End Enum
+
+    Public Enum OCCOBCReceiveOperations
+        ReturnOperation
+        Realise
+        OCCOBCReceiveAdd
+        OCCOBCReceiveEdit
+        OCCOBCReceiveAdviceClg
+        OCCOBCReceiveAuthorise
+        OCCOBCReceiveDDClear
+        OCCOBCReceiveRealise
+        OCCOBCReceiveCancel
+        OCCOBCReceiveRevokRealisation
+        DeleteAllBill
+        DeleteOneBill
+        DeleteBatch
+        EN_BATCH_VIEW
+        IBCClerance
+        OCCRECAdd
+        ReceiveChqs_InterBr
+        ChangeTran
+        ReturnCCBC
+    End Enum
+
+    Public Enum OffLineIndEnum
+        Yes
+        DuringDayOffLine
+        oimOffLineNStatus
+        TerminalReplica
+        Online_DataEntry_PostDone
+        Offline_DataEntry_PostPending
+        OFFLINEDATA
+        TransactionMannual
+        OffLine
+        igOffLine
+        OffLineTransaction
+        OnLine
+        OffLineInd
+    End Enum
+
+    Public Enum OperationModeNumbers
+        OperationMode_Create
+        OperationMode_Modify
+    End Enum
+
+    Public Enum Organization
+        Code
+        Description
+    End Enum
+
+    Public Enum PaidIndEnum
+        Reversed
+        Stoped
+        UnPaid
+        Paid
+    End Enum
+
+    Public Enum passentrytype
+        CreditEntry
+    End Enum
+
+    Public Enum PassingIndicatorEnum
+        enmPassingSOD
+        enmPassingSODIgnore
+        Complete
+        Over
+        CANotAllowed
+        AllowedContraUpto
+        CAAllowedUptoSFF
+        WARNING
+        PASSSUPERVISOR
+        UNPASS_TRANSECT
+        PASSCLG
+        WarningCLG
+        PassingIndicatorAllowOnlyNonCashTransaction
+        PassingIndicatorStopPayment
+        PassingIndicatorTPAnyAmount
+        PassingIndicatorNonTPLimitedAmount
+        CHECK_CREDITLIMIT_CREDITABLEAMT
+        CHECK_CLEARBALANCE_DRAWINGPOWER
+        CHECK_CLEARBALANCE_PENDINGCLG
+        CHECK_CONTINUOSLY_PENDING_CLEARING
+    End Enum
+
+    Public Enum PassingIndTrnEnum
+        OtherBranchCHG
+    End Enum
+
+    Public Enum PassRejectEnum
+        PassEnum
+        RejectEnum
+    End Enum
+
+    Public Enum PayOrderPrintStatusEnum
+        NotPrinted
+    End Enum
+
+    Public Enum PayOrderStatusEnum
+        POIssued
+        DrawnByCustomer
+    End Enum
+
+    Public Enum PendingTransactionEnum
+        Copied
+        FrontDesk
+        ReversedTransaction
+    End Enum
+
+    Public Enum PensionStatusEnum
+        PensionClosed
+    End Enum
+
+    Public Enum PLNatureEnum
+        Income
+        TradingAccount
+    End Enum
+
+    Public Enum PostingStatusEnum
+        NotSet
+        Allow
+        No
+        Yes
+        Allowed
+        No_Posting
+    End Enum
+
+    Public Enum PrintInstrumentEnum
+        NotPrinted
+        Printed
+    End Enum
+
+    Public Enum ProccessEnum
+        Authorisation
+    End Enum
+
+    Public Enum ProgIdEnum
+        prgidDDIssueRegChennai
+        prgidddissueregister
+    End Enum
+
+    Public Enum QueryType
+        Trans
+    End Enum
+
+    Public Enum RateTypeEnum
+        Normal
+    End Enum
+
+    Public Enum RealStatusEnum
+        IBRealised
+    End Enum
+
+    Public Enum ReceiveByEnum
+        DD
+        Transfer
+        Clearing
+    End Enum
+
+    Public Enum ReceivePayEnum
+        Receive
+        Pay
+    End Enum
+
+    Public Enum ReceivePayInTransitEnum
+        Receive
+        Pay
+    End Enum
+
+    Public Enum RemainAmtPayModeEnum
+        CURRENTACCOUNT
+        CASH
+        ACCOUNT
+    End Enum
+
+    Public Enum RemarksTypeEnum
+        GeneralTransfer
+        AllTransaction
+        Withdrawal
+        Deposit
+    End Enum
+
+    Public Enum RemarkTypesEnum
+        CustomerDead
+    End Enum
+
+    Public Enum RemitCodeEnum
+        JVCode
+    End Enum
+
+    Public Enum RemittanceParam
+        CashPayable
+        ClearingPayable
+        DraftPayable
+        isRemitPayOrder
+        DDCommission
+        LocalChequeCommission
+        BCCommission
+        OnUsChequeCommission
+        OnLineCommission
+        DemandDraft
+        DDByBranch
+        POByBranch
+        MTTByBranch
+        MT
+        Fxr
+        EditDrawalAC
+        EditSwiftMTA
+        EditNostroAC
+        EditIBankAC
+        RemittReason
+        DD
+        PO
+        TT
+        MTTT_Pmt
+        MTTT_Rec
+        CurrentAcno
+        V_PayOrders
+        III_DDBearerCert
+        CheckTrndateForPayorder
+        BC
+        OtherBankPO
+        DraftOrPayorder
+        BankerCheque
+        BCPO
+        PhysicalInstruments
+        ReciptsIssued
+        Instruments
+        RemitDDPara
+        RemitBCPOPara
+        GLPayableForCancel
+        GLPayableForRevalidation
+        GLPayableForCharges
+        GL
+        SelfMTTTMiscCharges
+        DemandDraftMiscCharges
+        PayOrderMiscCharges
+        HeadOfficeAccount
+        MT_TT_FC
+        OpenDD
+        Mail_Transfer
+        Telegraphic_Transfer
+        StockPayOrder
+        RemitName
+        All
+        Demand_Draft
+        Pay_Order
+        TT_Credit_Transfer
+        Own_Cheque_Credit
+        ArAccount
+        PayOrder
+        SoldAmount
+        RemitCanclType_BC
+        RemitCanclType_DD
+    End Enum
+
+    Public Enum RemitteeBankEnum
+        OurBank
+        ConstituentBank
+    End Enum
+
+    Public Enum RemitTransOperationType
+        PaidDrafts
+        ManualDrafts
+        ElectronicIssuedDrafts
+        LostDraftsRepayment
+        ManualLostDraftRepaymentClaim
+        ElectronicLostDraftRepaymentClaim
+        Issue_DD_Reissue
+        Payment_DD_Reissue
+        Cancel_DD_Reissue
+        Issue_DD_Substitute
+        Payment_DD_Substitute
+        Cancel_DD_Substitute
+        IS_LD
+        IS_PO
+        RE_Inst_TT
+        RE_b_TT_L
+        IS_Auth_LD
+        IS_Auth_PO
+        RE_Auth_LD
+        RE_Auth_PO
+        IS_HO
+        IS_TT
+        IS_DD
+        DD_Origination_Payorder
+        DraftParty_Reversal_Authorisation
+        DDParty_Reversal_Authorisation
+        DDParty_Cancel_Entry
+        DDParty_Revalidation_Authorisation
+        DraftParty_DuplicateAuthorisation
+        Damage_DD_Duplicate_With_BC
+        DDParty_Lost_Transaction_DuplicateEntry_Doubt
+        Damage_Instrument_Duplicate_With_BC
+        BCPO_Lost_Transaction_DuplicateEntry
+        Damage_DD_Duplicate_Without_BC_Authorisation
+        Damage_Instrument_Dulicate_Without_BC_Authorisation
+        BCPO_Lost_Transaction_Authorisation
+        Lost_Transaction_Authorisation_Doubt
+        BCPO_Stop_Payment
+        Instrument_Stop_Payment
+        BCPO_Revoke_Stop_Payment_Authorisation
+        BCPO_Stop_payment_Revoke_Authorisation_Doubt
+        DDCopyEntry
+        DDDuplicateLetter
+        DDLost
+        DDFoundInventory
+        DDPaidInventory
+        DDPaidLost
+        BCPOStopPay
+        BCPOFoundInventory
+        BCPOPaidInventory
+        BCPOPaidLost
+        Cancellation
+        Revalidation
+        IssueEntry
+        DDPaidRevalue
+        DuplicateCancellation
+        DupDD
+        DuplicatePayment
+        Annulment
+        Duplicate_Cancellation
+        DD_LostReversal
+        Discard
+        IssueDD
+        IssueDupDD
+        IssueBC
+        DuplicateDraft
+        RemitAdvicePaid
+        RemitAdviceActivated
+        RemitAdviceCancelled
+        DraftLostSOc
+        DraftLostPurged
+        DraftLostStopped
+        Encashment
+        BankRevalidated
+        ReIssueLost
+        BackLaterAdvice
+        IndemnityReceived
+    End Enum
+
+    Public Enum RemitTrnTypeEnum
+        PayOrderPayment
+    End Enum
+
+    Public Enum RePayAdjType
+        LoanTenureRed
+    End Enum
+
+    Public Enum ReportEnum
+        rptBalBook3
+        rptBalanceBook
+        rTrialBalanceNepalSummaryWithOpening
+        rTrialBalSummaryWithOpening
+        rTrialBalanceNepal
+        rTrialBal
+        rTrialBalanceNepalSummaryWithOutOpening
+        rTrialBalSummaryWithOutOpening
+        rTrialBalanceNepalWithOutOpening
+        rTrialBalWithOutOpening
+    End Enum
+
+    Public Enum ReportId
+        rptBusinessGuarantorLmtRpt
+        LimitRegister
+        DraftPendingEntryRegister
+        DDUnPaidRegister
+        QISRegister
+        LimitSummaryRegister
+        LimitDetailRegister
+        FdcbsrateMaturitySumm
+        FdcbsrateMaturityDet
+        ODInterestWiseAnalysis
+        ENT_WEALTH_OF_SYVIRIO_DATEWISELIST
+        ENT_WEALTH_OF_SYVIRIO
+        PartyStatement
+        LoansStatement
+        LoanPartyStatement
+        rptDDIssueRegChennai
+        rptddissuereg
+        PRIntSched
+        BudgetPraposalIncrease
+        BudgetPraposalDecrease
+        AbnormalCollectionRegister
+        DailyDepositExcessCashReg
+        MemberMinMaxBalOtherBank_M
+        MemberMinMaxBalOtherBank
+        IntPayoutFDSumPayToAcWise
+        IntPayoutFDDetPayToAcWise
+        IntPayoutFDSumm
+        ATMNimbus
+        EVBEFENDayWiseBalSt_Details
+        EVBEFENDayWiseBalSt_Summary
+        Outstanding_ACTypeWise_Register
+        Statement_of_Installment_Recd_Credited_to_Share_Capital_RetReg
+        Statement_of_Installment_Recd_Credited_to_Share_Capital_Summary
+        Statement_of_Installment_Recd_Credited_to_Share_Capital_Detailed
+        Member_Wise_AC_Outstanding_Register
+        rptRegPMMaster
+        rptPMListWithTransactins
+        rptPMTransactionList
+        rptCRRAccounts
+        rptATMProfile
+        rptGLCBSCBSBalTallyTsfBranch
+        rptGLCBSCBSBalTallyWithoutTsfBranch
+        MultiCurrencyReceiptPaymentBaseTypeWise_witCrDrBal
+        MultiCurrencyReceiptPaymentBaseTypeWise
+        MonitorySummaryReport
+        BalanceTallyDiffAmt
+        BalanceTally
+        PartyStatementDab
+        EVBEFENPartyStatementDAB
+        WrittenOffInterest
+        PeldavoLoanStatementReport
+        FDLedgerForPeldavo
+        GLPLTransReport
+    End Enum
+
+    Public Enum ReportOption
+        DetailedReport
+        Summary
+        TripleColumn
+    End Enum
+
+    Public Enum ReportScreen
+        Inoperative_Account
+        InwardChaqReturn
+        TransactionDeletion
+    End Enum
+
+    Public Enum ReportTypeEnum
+        HTML
+        EXcel
+        NormalBS
+    End Enum
+
+    Public Enum ReversalTypeEnum
+        Reversal
+    End Enum
+
+    Public Enum RpEnum
+        AnnualIncomeRegister
+        costcenterledger
+        costcenterledger1
+    End Enum
+
+    Public Enum RptFileTypeEnum
+        Maincrp
+        frptFileTypeNormalReportOnPaper
+        frptFileTypeExcel
+        CrystalReport
+        Crystal
+        Rpt
+        Datareport
+        Active
+        CrystalReports
+        CRY
+        rptTypeCrystal
+        rptNew
+        PDF
+        actReportfile
+        CrystalReport_204
+        Crpt
+        RTF
+        Excel
+        iCBS
+        CrystalFile
+        rptFile
+        RptInline
+        crptFileCrystalReport
+        cmTrialNotProcessed
+        rptFileQuery
+        rptFileMultiLang
+        CR9
+        FTCrystal
+        MainReport
+        Portrait
+        Report
+        CrystalReport2003
+        PrimaryFile
+        rptExcel
+        RptLayout
+        RepUserId
+        File
+        Embedded
+        OneView
+        PaperView
+        Normal
+        PasbookSAll
+        Register
+        CR
+        Crystal_Report_Active
+        Landscape
+        CRP_REPORT
+        CrystalRptFile
+        FileTypeCrystal
+        FileTypeHtml
+        GrdRptFile
+        rptCrystalReport
+        CBO
+        REPORT_PREVIEWS
+        REPORT_PRINTS
+        STIMULSOFT
+        crptFile
+        Standard
+        HeadOffice
+        DataModule
+        FileCrystal
+        crptPdf
+        ReportFile
+        BaseReport
+        BIN
+        [Default]
+        rptFileA4PortraitFont10
+        crReportFileRPT
+        CSDisk
+        Crystal_Report
+        RPT_File_rpt
+        CrystalReportFile
+        RptFileCrystal
+        clsreport
+        ReportObject
+        Reports
+        Reports2
+        CryRpt
+        CRSubReport
+        crptToWindow
+        rptDReport
+        Transaction
+        Deposit
+        General
+        ReportDocument
+        BinaryFormat
+        CrystalReportFiles
+        rptTypeText
+        rptTypeClassic
+        Regular
+        Branches
+        RPTData
+        Pdf_File
+        STAND
+        rptApplReport
+        Crp
+        rptFileCrdet
+        Detail
+        Summary
+        LoanRegisterReports
+        rptFileRPT
+        rptDesignedFile
+        Clearing
+        RPTNT
+        MapPath
+        Financial
+        PageWise
+        cdxiRtfEditableFormat
+        cdxiRtfFormat
+        Preformatted
+        Keys
+        EReportFile
+        rptRPT
+        DotMatrix
+        GrouByHeads
+        None
+        CrystalLandscape
+        RPTRDLC
+        RPTBankSpecific
+        RPT_SELECTION
+        RPT_DIALOGUEBOX
+        RptReport
+        MDB
+        Loan
+        CrystalDB
+        edmsrpt
+        RTPFileType
+        File_PDF
+        FILE_RPT
+        CrystalReportFileType
+        Std
+        PDFFile
+        CBS
+        Template
+        CrysReport
+        crptFileCRF
+        RPT_REP
+        WITHPATH
+        RPT_FILE_CRYSTAL
+        rptCrystalFile
+        CRPrintingFile
+        Crystal_Report_File
+        rptFileCrystalReport
+        rptFile_Active
+        RPTPreview
+        RPTPrint
+        rptStdFormA4V
+        ExcelFile
+        Basic
+        Grid
+        CrystalReport_rpt
+        rptFileCrystalLayout
+        RPT_FILE
+        Memory
+        frptr
+        STANDARDREPORT
+        CR_RPT
+        TextFile
+        RPTXml
+        ExportReport
+        Scroll
+        Daily
+        Monthly
+        crppPath
+        RPT_RDLC
+        Detail_Report
+        XLS
+        ReportCrystal
+        ctRPT
+        RPTTYPE_PDF
+        RPT_Crystal
+        RPT2
+        RPT_REPORTDOCUMENT
+        rptHOA
+        crptRPT
+        Crystal2011
+        Dat1
+        CustomizedServerReports
+        Frpt
+        csr
+        rptFileCPT
+        Rpt_PDF
+        eRptFileOption_Text
+        CrystalWebReport
+        rftCrystal
+    End Enum
+
+    Public Enum RTGSMessageType
+        RTGS
+        NEFT
+    End Enum
+
+    Public Enum RuleNo
+        UpdatePrinciple_56
+        CheckDRBalAtAcOpen
+        EnableGenProcChgVchAtAcOpen
+        LoanValueDateCharges
+    End Enum
+
+    Public Enum RunningNumberIntialiseWhen
+        DayBegin
+        Daily
+        Yearly
+        Never
+    End Enum
+
+    Public Enum RunningNumbersEnum
+        ChangeHistoryBatchID
+        CBSParameter
+        CorrectionBatchId
+        BatchID
+        BatchNo
+        BatchIDCode
+        CorrectionBatch
+        nmTransactions
+        eChangeLogAuto
+        BatchNumber
+        CorrectionHistBatchID
+        BatchID_Correction
+        Correction_BatchID
+        TrxBatchID
+        GenericClientCode
+        ChangeHistory
+        ChangeHistory_ChangeSeqNo
+        ChangesBatchID
+        ChangeBatch
+        BatchNumberCorrection
+        E_CorrectionBatchId
+        AccountCorrectionBatchNo
+        iMainCorrectionBatchID
+        BatchIDNumber
+        ChangeHistory_M
+        AUTOCORRECTION
+        ChangeBatchID
+        ChangeHistoryNodeslno
+        BATCH_ID
+        SingleNecessity
+        ChangeLedgerBatchID
+        Batches
+        hisTransactionNo
+        EditBatchID
+        ChangeHistoryNumber
+        OthersAuto
+        cCashInTransitParameter
+        dbRemarksCode
+        AddChanges
+        chargesMaster
+        FolderNumber
+        InterBranchTransferBatchNo
+        CreditRatePatternLog
+        Transaction_Number
+        CustomerNumber
+        AUTO_NO
+        ChangeHistoryNo
+        EnuBatchID
+        ChangeHistoryBatch
+        pBatchID
+        BlackBox
+        NextCustomerTypeControlChgNo
+        ChangeHistoryBatchNo
+        UpdateCorrectionBatch
+        DelChnlParameters
+        UniqueRunNo
+        CorrectionBathchID
+        ChangeSetNo
+        XChanges
+        ForwardBookingID
+        Batch
+        eFxPolicyParameter
+        ChangeHistoryLevel
+        sbBatchID
+        LogOfSystemChanges
+        Correction
+        TransactionID
+        eRunChangeLog
+        dBatchID
+        TokenNumber
+        HistoryNumber
+        giBatchID
+        LocalCorrectionNo
+        InsuranceActransaction
+        enuChangeHistory
+        BDCReturnsGenerated
+        CB_NEXT_SERIAL
+        JointNamesHistory
+        rBatchToken
+        LDB
+        ChangeHistory_RefNo
+        CorrectionBatchNo
+        GenerateBatchID
+        EDID
+        EODNo
+        IAuthUserID
+        HistoryChangeNo
+        msqCorrectionOperations
+        RunNumLockerParameterCorrectionBatchID
+        ChangeHistoryRunNo
+        CorrectionID
+        MobileRechargeNumber
+        NPAsubcodeMstUniqueid
+        Change_Number
+        Nominee_Details
+        ChangesHistoryId
+        ScrollID
+        AuditRefNo
+        ChangeHistoryCode
+        enmAuditTrailBatchID
+        BATCHSOURCELNo
+        PPFCurrencyCode
+        PassingLevelIDValue
+        PowerOfAttorneyChangeHistory
+        runPrtDetailsTransfer
+        ChangeHistoryRef
+        UTRNO_24
+        REFNO
+        MoneyExchangeNumber
+        ChangesReferenceNumber
+        rnRemarkMultiple
+        BatchIDs
+        CorrectionNo
+        mBatchID
+        NextChangeHistoryISN
+        ChangeNumber
+        ChangeHistorySerialNo
+        OperationLog
+        StandingInstruction
+        AuditTrail
+        cBatchNumber
+        mtTransactioncode
+        TranNumber
+        TrialSchemeVMMaster
+        enuBatch
+        TellerCashLimit
+        Terminals
+        rnChangeHistory
+        TransportMaster
+        ChangeHistorySlno
+        ChangeHistoryID
+        ChangeHistory_BatchID
+        VaultMaster
+        RunnNum_ChangeHistory
+        ChangeDetailId
+        RecordChange
+        HistoryChanges
+        ChangesLogNumber
+        PK_Insurancecontrol
+        Changes
+        CLG_Scroll_ID
+        enuIBRNPstVchInTrfAcc
+        RunningNumbers_CashPayIn_ScrollNumber
+        RunningNumbers_CashReceipt_ScrollNumber
+        RunningNumbers_DebitClearing_ScrollNumber
+        RunningNumbers_CreditClearing_ScrollNumber
+        RunningNumbers_Transfer_ScrollNumber
+        RunningNumbers_TD_BatchTransaction
+        CHANGE_HISTORY
+        TransNum
+        Customer
+        TDBatchNumber
+        ScrollIDs
+        TDBatchNumbers
+        SharedTransBatchNumbers
+        BatchNumberOffline
+        Batchno_TDBatchNO
+        DayTransaction
+        Loan_Debit_GuaranteeNo
+        TDBatchNo
+        CustomerCode
+        Nominees
+        LoginHistoryNo
+        VoucherNo
+        CustomerNo
+        TrfBatchNo
+        CRClgScroll
+        DRClgScroll
+        CRCashScroll
+        DRCashScroll
+        TDRateCode
+        UserNo
+        PassingLevelNo
+        NomineeNo
+        pBuyerCode
+        pTransportCode
+        GuaranteeNo
+        DelChnlAccessLog
+        TdRunnigReceiptNo
+        AtmAsciiFileNo
+        LCTrxMLFileNo
+        PersonaliseChequeBookAscii
+        LimitCorrection
+        NEFTUTRNO
+        VirtualChequeNo
+        RecPayNo
+        ChangeHistoryAutoNumber
+        UserCode
+    End Enum
+
+    Public Enum SBAuthorisationStatus
+        Not_Authorised
+        Authorised
+    End Enum
+
+    Public Enum SchemeBaseTypeEnum
+        GlAdvancePL
+        AbstractAnnuity
+        PurwaAnnuity
+        SbPassBk
+        CaPassBk
+        SpecialDeposit
+        FixedDeposit
+        LoanAgainstDeposit
+        SbPassbook
+        CaPassbook
+        CcOverdraft
+        Overdraft
+    End Enum
+
+    Public Enum ScreenStatusEnum
+        VisibleOnScreen
+        Modify
+        Deleted
+        Rejected
+    End Enum
+
+    Public Enum SearchBasisEnum
+        sbByCode
+        sbByFullKey
+        sbByBasicKey
+        FETCH_BY_COMMONCODE
+        FETCH_BY_FULLKEY
+        FETCH_BY_BASICKEY
+        CodeNumber
+        CodeString
+        AccountNoString
+        AccountNoNumber
+        CustomerNoNumber
+        NONE
+        ON_CATEGORY
+        ON_CODE
+        ON_INTRATEMASTER
+        MULTIPLE_CATEGORY
+    End Enum
+
+    Public Enum SecurityTypeEnum
+        Secured
+    End Enum
+
+    Public Enum SITypeEnum
+        sitFixed
+        Fixed
+    End Enum
+
+    Public Enum spOrder
+        Code
+        AlphaCode
+    End Enum
+
+    Public Enum SSStatusEnum
+        Created
+    End Enum
+
+    Public Enum StandardCodesEnum
+        DefaultPassingEnum
+        Loan_Passing_With_Balance_Short
+        NoDebitBalanceAllowedinAc
+        PassingWithPendingClgRestrictionEnum
+        PartPassPermitted
+    End Enum
+
+    Public Enum Statement
+        ProfitLoss
+        BalanceSheet
+    End Enum
+
+    Public Enum Status
+        Authorised
+        Adjusted
+        DeleteUpdate
+        Unadjusted
+    End Enum
+
+    Public Enum StatusEnum
+        Initialised
+        Rejected
+        Authorised
+        Closed
+        Posted
+    End Enum
+
+    Public Enum Statuses
+        Pending
+    End Enum
+
+    Public Enum StatusTypeEnum
+        EffectedTransaction
+        ReversedTransaction
+    End Enum
+
+    Public Enum StatusTypesEnum
+        Good
+    End Enum
+
+    Public Enum StopPayStatusEnum
+        Live
+        Executed
+    End Enum
+
+    Public Enum StopReversalEnum
+        StopPayment
+        Reversal
+    End Enum
+
+    Public Enum StoredProcedureType
+        VerifyLiquidisation
+        TransferScroll
+        GetTransferBatches_SP
+        SP_NPA_REPORTS
+        MonthlyReportSP
+        GetScrollBrDtls
+        Report_BankWiseClgScroll
+        GetCreditClearing
+        GetSlipClgBooking
+        vstl_REPCashBook
+        VSTL_REPManagementDayEnd
+        VSTL_REPProfitLoss
+        TrialBalance
+    End Enum
+
+    Public Enum SubAcTypeIND
+        GoldLoan
+        Guarantee
+        ACTOD
+        ACTL
+        TempOverdraftAdv
+        TempODLoanAcNo
+    End Enum
+
+    Public Enum SuccessFailureEnum
+        Success
+    End Enum
+
+    Public Enum SuretyMasterStatusEnum
+        mtdeleted
+    End Enum
+
+    Public Enum SystemGenerated
+        [True]
+        Yes
+        SystemGenerated
+        None
+    End Enum
+
+    Public Enum SystemGeneratedEnum
+        Yes
+        System
+        SystemGenerated
+    End Enum
+
+    Public Enum SystemGeneratedTypesEnum
+        NotGenerated
+    End Enum
+
+    Public Enum SystemGenerationEnum
+        SysGen_Actual
+    End Enum
+
+    Public Enum SystemGeneretedEnum
+        System_Generated
+    End Enum
+
+    Public Enum TableNumberEnum
+        ChangeHistory
+        tblRateMaster
+    End Enum
+
+    Public Enum TableTypeEnum
+        All
+    End Enum
+
+    Public Enum TDNatureEnum
+        OnDeposit
+        Daily
+        RecurringDeposit
+        FixedDeposit
+        PrematureWithdrawal
+        PreMature
+        FDR
+        Dailing
+        TD
+        Recurring
+        eTermDeposit
+        eRecurringDeposit
+        BeforeCompMture_Amt
+        OnMaturity
+        RD
+        Frd
+        RecurDeposit
+        TermDeposit
+        Deposit
+        FDWithNonReinvestment
+        Cumulative
+        clsOnFlow
+        clsRecurring
+        Flexi
+        Regular
+    End Enum
+
+    Public Enum TDSOperationsEnum
+        AccrueInterestAmount
+        Fresh
+        Entry
+        Accounting
+        TDSReversed
+        TDSAdd
+        TDSModify
+        TDSDelete
+        TDSView
+        TDSPayToGov
+        AddTDSForPassbookHolder
+    End Enum
+
+    Public Enum TernaryEnum
+        Yes
+    End Enum
+
+    Public Enum TokenStatusEnum
+        eToken
+    End Enum
+
+    Public Enum TransactionAccountEnum
+        Revenue
+        Expenses
+    End Enum
+
+    Public Enum TransactionAllowTypeEnum
+        gCashAllowed
+        gTransferAllowed
+    End Enum
+
+    Public Enum TransactionAuthorisedEnum
+        AUTHORISED
+    End Enum
+
+    Public Enum TransactionAuthorisedStatusEnum
+        TransactionAuthorised
+    End Enum
+
+    Public Enum TransactionAuthoriseEnum
+        Authorised
+        NA
+        eUnAuthorized
+        AllAuthorised
+        UnAuthorised
+        AuthorisedTransaction
+        UnAuthorisedTransaction
+    End Enum
+
+    Public Enum TransactionCodeEnum
+        ChargesCreditTOD
+        ChargesMinBal
+        Credit
+        LedgerChargesRecoverNoClBal
+        FDOpening
+        Cash
+        Transfer
+        olddeposit
+        PenPayable
+    End Enum
+
+    Public Enum TransactionCodesEnum
+        Cash
+    End Enum
+
+    Public Enum TransactionCrDrEnum
+        DEBIT
+    End Enum
+
+    Public Enum TransactionEnum
+        InterestReceivable
+        ChargesPayable
+        PLTransfer
+        InterestPayable
+        OtherChargesPayable
+        GLOpening
+    End Enum
+
+    Public Enum TransactionModeEnum
+        tmTransfer
+        TClg
+        TDep
+    End Enum
+
+    Public Enum TransactionNatureEnum
+        Credit
+        Debit
+        ReceivableCredited
+        ReceivableDebited
+        CreditEffect
+        DebitTransfer
+        CreditTransaction
+        Cr
+        Dr
+        CashDr
+        ClgDr
+        CashCr
+        ClgCr
+        IntCr
+        AccInt
+        DebitTransaction
+        PendingCharges
+        Crdr
+        Dbcr
+        tnDebit
+        tnCredit
+        DebitCash
+        CreditCash
+        Receipt
+        Payment
+        CashDeposit
+        ClearingVoucherEntry
+        TransferDebit
+        TransferCredit
+        PartTrn
+        OutWardSecond
+        InWardFirst
+        CashDebit
+        TrCr
+        TrDr
+        TransCredit
+        OtherDebit
+        PVPCredit
+        InclinationDebit
+        Cash
+        Cr_Renamed
+        Dr_Renamed
+        GLTransaction
+        GLCr
+        PLCr
+        Local_Cheque_Issue
+        Cheque_Returned
+        tnMisc
+        DebitWithdraw
+        CreditDeposit
+        AgentCredit
+        CashCredit
+        ClearingDebit
+        ThirdPartyCredit
+        TrnNatureCashDebit
+        TrnNatureClearingDebit
+        TrnNatureCashCredit
+        TrnNatureTransferCredit
+        TrnNatureClearingCredit
+        Both
+        TransferContra
+        BankCharges
+        DrCash
+        DRClg
+        CrCash
+        CRClg
+        Withdrawal
+        ChequeWithdrawal
+        ChequeDeposit
+        Deposit
+        Cheque
+        Transfer
+        DebitCheque
+        bnException
+        DebitRenewal
+        CashAvailable
+        MiscCredits
+        InterestCredited
+        InternalDebits
+        SuspenseCredits
+        DrLocalAcs
+        CrLocalAcs
+        Clearing_Debit
+        Clearing_Credit
+        Transfer_Debit
+        Transfer_Credit
+        Cash_Credit
+        Cash_Debit
+        ClearingCredit
+        CashVoucher
+        DrTrf
+        CrTrf
+        enClCredit
+        enClDebit
+        CashSettlement
+        TransferSettlement
+        eFlg_BR
+        eFlg_Cr
+        eFlg_Dr
+        eACTypeBankCode
+        DBTransfer
+        CreditTransfer
+        CashWithdrawal
+        Contra
+        Clearing
+        LimitPayment
+        TrnCr
+        TrnDr
+        CrClearing
+        CrTransfer
+        DrClearing
+        DrTransfer
+        CashDeposite
+        ContraCredit
+        ContraDebit
+        DebitContraPayment
+        DebitContraReceipt
+        DebitPayment
+        CreditReceipt
+        CreditContraReceipt
+        CreditTransferReveral
+        CreditPayment
+        DebitTransferReversal
+        CreditTransferTo
+        DebitTransferTo
+        cBoth
+        cDebit
+        Advances
+        tnCash
+        tnTransfer
+        tnCashDebit
+        tnTransferDebit
+        Credit_ByCash
+        Debit_ByTransfer
+        Provision
+        PenalBaseInterestForBackDatedInt
+        CreditBalanceChargeRecoverNoClBal
+        Credited
+        Debited
+        TrnNatureCredit
+        TrnNatureDebit
+        CreditTrn
+        DebitTrn
+        DrDebit
+        CrCredit
+        Interest_Payable
+        Penal
+        fcmcredit
+        fcmdebit
+        enmNCrDr
+        enmNDr
+        JournalDebit
+        eDebit
+        eCredit
+        DebitNature
+        CreditNature
+        CashCreditNature
+        enLiabilityCredit
+        enAssetDebit
+        tNatureCashWithdrawal
+        tNatureClearingOW
+        tNatureCreditTransfer
+        tNatureCashDeposit
+        tNatureClearingIW
+        tNatureDebitTransfer
+        Dr_3
+        NonFundBased_OTC_DebitMarketAmt
+        NonFundBased_OTC_CreditDueTo
+        WithdrawalByTransfer
+        ClearingDr
+        WithdrawalByCash
+        DepositByCash
+        DepositByTransfer
+        ClearingCr
+        tnfCredit
+        tnfDebit
+        IsDebit
+        IsCredit
+        SIDebit
+        SICredit
+        DebitByBCPO
+        ContraEntry
+        CreditByBCP
+        CreditByLocalClearing
+        Radjust
+        Padjust
+        CreditByTransfer
+        CrByTransfer
+        OtherBankBusinessCredit
+        OtherBankBusinessDebit
+        enmTrnNatureDebit
+        enmTrnNatureCredit
+        AccountReceivableDebit
+        Internal
+        AccountReceivableCredit
+        External
+        Local
+        CashB
+        LocalC
+        NA
+        TransactionNatureCredit
+        TransactionNatureDebit
+        CORRECTIONCR
+        TRNOUTCREDIT
+        enuCashWithdrawal
+        enuCashDeposit
+        enuClgProcessingDr
+        enuClgProcessingCr
+        enuTrfCr
+        enuTrfDr
+        Debits
+        GLCredit
+        LoanRecovery
+        GLDebit
+        OpeningBalanceCredit
+        OpeningBalanceDebit
+        UnclearedBalanceCredit
+        CreditByCash
+        CreditClearing
+        DebitClearing
+        Withdraw
+        CashWithdraw
+        DrTfr
+        CrTfr
+        System
+        DebitByCheque
+        TrTransfer
+        enmCash
+        enmClearing
+        enmTransfer
+        enmReverseCash
+        enmReverseTransfer
+        enmReverseClearing
+        trnCredit
+        trnCash
+        trnClearing
+        trnTransfer
+        gCredit
+        gDebit
+        CashOut
+        ClearingOut
+        ClearingIn
+        LocalClearingOut
+        DrAdj
+        CrDr_Cr
+        CrDr_Ct
+        CrDr_Dr
+        CrDr_Dt
+        Credit_Cash
+        Credit_Clearing
+        Credit_Transfer
+        Debit_Cash
+        Debit_Clearing
+        Debit_Transfer
+        Virtual
+    End Enum
+
+    Public Enum TransactionPassRejectEnum
+        Pass
+        Passed
+        Reject
+        RejectTransaction
+        PassTransaction
+        dTrnPass
+        dTrnReject
+        Passing
+        chTransactionReject
+        Rejected
+        TransactionPass
+        TransactionReject
+        FOR_PASS
+        FOR_REJECT
+        Rejection
+        PassValue
+        RejectValue
+        PassTran
+        RejectTran
+        Pass_Record
+        enmPass
+        enmReject
+        dRejected
+        Pass_Authorise
+        PassCode
+        RejectCode
+        PassMode
+        RejectMode
+        PASS_TRANSACTION
+        REJECT_TRANSACTION
+        ePassFlag
+        eRejectFlag
+        RejectInd
+        PassInd
+        giTransactionPass
+        pntPass
+        pntReject
+        enuTransactionPassed
+        enuTransactionRejected
+        Reject_2
+        ePass
+        eReject
+        mPass
+        PassTrn
+        RejectTrn
+        PassTra
+        rejectTra
+        PassNo
+        PassYes
+        MSG_REJECT
+        MSG_PASS
+        Authorised
+        PassEnum
+        RejectT
+        FullPass
+        Authorise
+        tpReject
+    End Enum
+
+    Public Enum TransactionsEnum
+        InterestPayCreditedForMember
+        InterestCreditedForMember
+        TDSPayableCreditedEnum
+        InterestPayable_Interest_Adjustment
+    End Enum
+
+    Public Enum TransactionStatusEnum
+        Cash
+        RejectTransaction
+        chTransactionReject
+        Active
+        Deleted
+        Reversed
+        Varified
+        Delete
+    End Enum
+
+    Public Enum TransactionsTypeEnum
+        BookTransfer
+    End Enum
+
+    Public Enum TransactionType
+        Transfer
+        ContraCredit
+        ContraDebit
+        OutwardClearing
+        TransactionLoanScheduleChequeDeposit
+        LoanRecoveryThroughTransfer
+        Returned_At_Clearing
+    End Enum
+
+    Public Enum TransactionTypeEnum
+        HO
+        Contra
+        Transfer
+        LoanCharges
+        GL
+        CASH
+        RECEIPT_THROUGH_CASH_INSTRUMENT
+        CASH_CLOSING
+        Loan_Amout_withdrawal_Reversal
+        PayAgainstLoan
+        Receivable
+        WithConv
+        TD_Interest
+        ReverseWithConv
+        Payable
+        Loan
+        TTType
+        Debit
+        Credit
+        Funds_Realized
+        TrnTypeTransfer
+        VarCharges
+        acTypeDr
+        GLTransactions
+        Credittransfer
+        FdExtension
+        CLEARING
+        Int_On_Deposit_Payable
+        ChargesGenerated
+        InsuranceChargesGenerated
+        Int_On_Deposit_Effect
+        ChargesEffect
+        Cash_Coupon
+        IR_Returned_Charges
+        CashTrans
+        TransferTrans
+        LoanIssueDue
+        LoanIssueWithMarginDue
+        tFreeze
+        SystemGenerated
+        CashTransaction
+        ClearingTransaction
+        TransferTransaction
+    End Enum
+
+    Public Enum TransactionTypesEnum
+        CardIssueCharges
+        ARSInwardCHQReturn
+        Cr_Return
+        ClearingTransaction
+        GeneralLedgerTrn
+        GeneralTransaction
+        InterBranch
+        Other
+        ttCash
+        ttTransfer
+        ttNarration
+        ttInterestPayment
+        Contra
+        CBINT
+        JVTFR
+        Provision
+        Transfer
+        Cash_Deposit
+        OtherRecovery
+        Interest
+        TDS
+        IntRec7Dep
+        ClgTransaction
+        enmTrnTypeTransfer
+        Clearing
+        ttfTransfer
+        ttfLockerReceipt
+        TransferDebit
+        GovtChallan
+        VAT
+        FundsTransfered
+        Charges
+        LoanEITransfer
+        InterBranchVoucher
+        FreeFurnSupervision
+        FDIXO
+        LoanRev
+        BranchTrans
+        Cash
+    End Enum
+
+    Public Enum TransauthEnum
+        Authorise
+        TRANSACTION_AUTHORISED
+    End Enum
+
+    Public Enum TransAuthStatusEnum
+        Authorised
+    End Enum
+
+    Public Enum TransCodeEnum
+        LoanODCharge
+    End Enum
+
+    Public Enum TransferBatchEnum
+        All
+        UnifiedTransfer
+        TransferExpenditureReg
+        TransferSection
+        KattaChada
+        KattaUdhar
+        BajarChada
+        BajarUdhar
+        MojudaChada
+        MojudaUdhar
+        PayOrderNo
+        SendiNikasi
+        Chek_BG_FDR_INV
+    End Enum
+
+    Public Enum TransferBatchListEnum
+        Credit
+        Debit
+        All
+        Tallied
+    End Enum
+
+    Public Enum TransferScroll
+        FDPayment
+        Transfer
+        Deposit
+        Income
+        Auto
+    End Enum
+
+    Public Enum TransFieldTypeEnum
+        TrnTypeSICharges
+        TrnTypeCharges
+    End Enum
+
+    Public Enum TransFunds
+        CashierTransactions
+    End Enum
+
+    Public Enum TransLevelLimitList
+        CashCredit
+        ClearingCredit
+        TransferCredit
+        CashDebit
+        ClearingDebit
+        TransferDebit
+        ClearingAgainst
+        OverdraftTrans
+        CreditCashLimit
+        DebitCashLimit
+        mCash
+        cCash
+    End Enum
+
+    Public Enum TransPrintAdviceEnum
+        Printed
+        NotPrinted
+    End Enum
+
+    Public Enum TransProcessEnum
+        ExceptionalTransfer
+        CASA
+        TransferTransactionOpr
+        InterestPostProcess
+        ManualCash
+        xxRemittance
+        SystemGenEOD
+        SavingTraslation
+        EntryfromFront
+        System
+        AccountClosing
+        PouchedTransaction
+        DuplicateCardIssueCharges
+        CR_TRN
+        EDIT_TRN
+        Authorisation
+        tpClearing
+        SystemProcess
+        UserProcess
+        Others
+        BCCTT_Transfer
+        TransClearing
+        CashierMovement
+        TransferCredit
+        OtherScreen
+        Cashier
+        DEFERENCE
+        BATCHSETTLEMENT
+        CASHIER_DENO
+        Operational
+        tpVchTxn
+        NotSet
+        Supervisor
+        SchedulerProcess
+        AutoTransfer
+        TrnReversalProcess
+        Correction
+        Modification
+        BooingCounter
+        BookingCounterWrkFlow
+        ClearingPostCredit
+        ClgMultipleCreditInsert
+        Financial
+        ClgNonCBS
+        BatchProcessing
+        CashBased
+        prProcessOnly
+        TPE_MANUAL
+        Deletion
+        Add
+        ProcTransCash
+        ProcTransPayment
+        ProcTransClearing
+        ProcTransTransfer
+        ProcTransVoucher
+        DataEntry
+        Verification
+        Delete
+        UndoDelete
+        AccountEntry
+        AuthorisationMode
+        VoucherEntry
+        TransactionSequence
+        vouchercancel
+        Rejected
+        Modify
+        UpdateAutho
+        ImmediateAuthorise
+        UpdateReject
+        UpdateDelete
+        Process
+        Normal
+        Cleared
+        Verified
+        CPCSPosted
+        TP_MainTransaction
+        tpProvision
+        tpAuthorisation
+        UnusualTransaction
+        SystemGeneratedTransaction
+        CBSGenerated
+        Authorise
+        Allotment
+        Reallotment
+        TrnAuthentication
+        DEALING
+        Cheque_Clearing
+        Passing
+        AcceptDeleteRequest
+        Slave
+        FrontDays
+        AcceptNewTransaction
+        PrintSettlements
+        eInsertTransaction
+        eUpdateTransaction
+        BackDatedAuthorise
+        BackDatedEntry
+        BackDatedDeleted
+        ClearingBatchDeletion
+        CPCSPayment
+        BackDated
+        CorrectionEntry
+        Remittance
+        CBSPostings
+        Loading
+        AdhocTrn
+        JournalForeign
+        FromEOD
+        FromBatch
+        Entry
+        Confirm
+        None
+        TrnWaitingAuth_FromBS
+        AfterDayEndProcess
+        TrnWaitingAuth_FromFS
+        OtherBranchTransAuth
+        Present_Trn
+        Delete_Trn
+        Modify_Trn
+        TrnEntry
+        OnDayTransaction
+        OnDayPassing
+        OnDayReversal
+        DayBeginTrn
+        AutomaticTransaction
+        Transfer
+        tpAutoCharges
+        Batch
+        FinancialTransaction
+        ExecutionThroughTrialBal
+        InterestProcessing
+        ProcessEOFY
+        InterestProjection
+        FDInterest
+        OnlineProcess
+        ForFDInterestProvision
+        DayEnd
+        WaitingForCashAuthorisation
+        WaitingForBackOfficeAuthorisation
+        AutoJV
+        DayBegin
+        Posting
+        SystemGenerated
+        InterBranch
+        ReverseCreditAfterMaturity
+        GuaranteeIssueApprop
+        tpBatchWise
+        NoValidationRequired
+        TDForFIFO
+        CBSClearing
+        TDIntApplication
+        TODLateInt
+        iCBS
+        BankProcess
+        DeptNonDeptOtherSimpleChgs
+        Interest
+        enmNonBatchTransaction
+        Individual_Transaction
+        Regular
+        eSystemGenerated
+        EntriesFromOtherDept
+        BankTransfer
+        INWARDS
+        DayEndProcess
+        EODProcesses
+        NPAProvision
+        EndOfDay
+        enuBatchProcess
+        enuNpaCalculation
+        Cash_DR_Payment_1
+        Transfer_Dr_5
+        PassingOrRejecting
+        internalTransfer
+        tpfSI
+        tpfForRepayment
+        eSystemGeneratedTransaction
+        SI
+        ProcessByAutoRun
+        OtherTransactions
+        AutoTransaction
+        Silent
+        OptionCR
+        EntryMode
+        RBI
+        TransferVoucher
+        IBC
+        enmClearing
+        General
+        Clearing
+        ptOnLine
+        ClearingTransaction
+        GeneralTransaction
+        TransInserted
+        TransGenVchNo
+        TransDeleted
+        TransChanged
+        TransAuthorised
+        BackDatedAuthorisation
+        RevokeAuthorisation
+        FrontDesk
+        RefNonAuthorisation
+        TransAuthorisation
+        TransThroughJournals
+        TransInComplete
+        TransRejection
+        TransDeletion
+        TransUpdation
+        GeneralTransReverse
+        DayClosing
+        Reversal
+        ConfirmationAfterFinalPosting
+        ConfirmationWithFinalPosting
+        ConfirmationAfterFinalApproval
+        Automatic
+        Inward_OverDifferences
+        GenTransferEntries
+        PrimaryTransactions
+        ControlledTransactions
+        Autho
+        AuthoriseProcess
+        CBS_CashBookTrans
+        LockerRent
+        LockerSystemEntry
+        CrossCurrency
+        Transaction_Entry
+        Transaction_Authorisation
+        Transaction_Cancel
+        ThroughVouchar
+        EntryTransPassing
+        SelfTransPassing
+        AuthorisationTransPassing
+        CoinTran
+        Authorised_Transaction
+        TransactionUnderEntry
+        TransTypeBalancing
+        cNotSet
+        cEntered
+        cReversed
+        byParameter
+        prcInstruction
+        gAdd
+        gDelete
+        gEdit
+        RealTransaction
+        Vouchers
+        Simulator
+        AutoBooking
+        NotSatisfactory
+        Inquiry
+        Undo
+        Teller
+        Inter_Branch_Transfer
+        MSS
+        TransactionsCreatedByBatchProcess
+        MakeClear
+        InitTrans
+        ReverseVch
+    End Enum
+
+    Public Enum TransStatus
+        Reversed
+    End Enum
+
+    Public Enum TransStatusEnum
+        Authorised
+        eTrnStatus_Auth
+        UnAuthorisedStatus
+    End Enum
+
+    Public Enum TransSystemGeneratedEnum
+        System
+    End Enum
+
+    Public Enum TranStatusEnum
+        PayOrder
+    End Enum
+
+    Public Enum TransTypeEnum
+        UnderTakings
+        CashDepositToOtherCurrency
+        INTEREST_SKIPING_AMOUNT
+        INTEREST_PAID_AMOUNT
+        Transfer
+        Clearing
+        CashPmt
+        BankLeadger
+        CBSTransfer
+        effect
+        Cleared
+        Cash
+    End Enum
+
+    Public Enum TransTypesEnum
+        Utility_Charges
+        Cash_Deposit
+        Intrabranch
+        Delayed
+        Transfer
+    End Enum
+
+    Public Enum TrnAuthorisedEnum
+        Authorised
+    End Enum
+
+    Public Enum TrnFDOptionEnum
+        Maturity_Option_Transfer_Premature
+        ChkTransaction
+        AccountRenewed
+        OpenWithoutReceiptPrint
+        Oldest
+        Renewed
+        trnfdAll
+        None
+        FDIntCalc
+        FDPayment
+        TDSTrn
+        FDProvision
+        AllOption
+        Null
+        TrnFD_Lien
+        NoOption
+        Distribution
+        AcNoChange
+        Renewal
+        RDReversal
+        Conversion
+        DpstDtChange
+        Extension
+        FDSimulatedReversal
+        NewDeposit
+        RenewRenewalRqst
+        DpstIRChangeRqst
+        RenewalName
+        Broken
+        CumulativeNonCumulative
+        RepayDepConverstion
+        TempOverdraft
+        New_Deposit
+        matured
+        heRenewal
+        heRepatriation
+        All
+        FDR
+        Reissue
+    End Enum
+
+    Public Enum TrnFDPayRecModeEnum
+        Cheque
+    End Enum
+
+    Public Enum TRNGENERATEDEnum
+        SYSTEM_GENERATED
+    End Enum
+
+    Public Enum TrnTypeCashEnum
+        CashCredit
+    End Enum
+
+    Public Enum TrnTypeEnum
+        ClearingTransfer
+        PayInstruments
+        CashReceipt
+        CreditEntry
+        DebitEntry
+        eCredit
+        eDebit
+        TransferOutClearing
+        LoanDisbReversal
+        Sundries
+        InterBankCredit
+        InterBranch
+        Cash
+        Clearing
+        CardCTS
+        vDeposit
+    End Enum
+
+    Public Enum TrnTypesEnum
+        CashPayment
+    End Enum
+
+    Public Enum TrueFalseEnum
+        Yes
+    End Enum
+
+    Public Enum TrxType
+        Cash
+        GL_AC_NO_CASH_TRN
+    End Enum
+
+    Public Enum TypeCodeEnum
+        HOBR_AC
+    End Enum
+
+    Public Enum TypeOfProductEnum
+        InsuranceAc
+    End Enum
+
+    Public Enum UserAuthoEnum
+        Authorised
+    End Enum
+
+    Public Enum UserIndicator
+        Discarded
+    End Enum
+
+    Public Enum VaultMasterStatusEnum
+        VaultMasterStatus_Create
+        VaultMasterStatus_Modify
+    End Enum
+
+    Public Enum VaultTrnOptionID
+        Credit
+        Debit
+    End Enum
+
+    Public Enum VchType
+        Interest
+    End Enum
+
+    Public Enum VouchersEnum
+        CollectCharges
+        CollectInsurance
+        Int7PenalIntColl
+        Int7IntColl
+        PenalIntCollection
+        Int30IntColl
+        NpaIntCollection
+    End Enum
+
+    Public Enum VoucherSequence
+        First
+    End Enum
+
+    Public Enum VoucherTakenFromEnum
+        Customer
+        Vchr_Supp
+        TTS
+        ATM
+        CardTrn
+        CI
+    End Enum
+
+    Public Enum VoucherTakingModule
+        LoanAccount
+    End Enum
+
+    Public Enum VoucherTransactionTypeEnum
+        LoanCreationByTransferTrn
+    End Enum
+
+    Public Enum VoucherTransactionTypesEnum
+        Transfer
+    End Enum
+
+    Public Enum VoucherTypeEnum
+        JournalVch
+        ContraVch
+        DebitInterestApplied
+        VOSHGDepositInt
+        ContraVoucher
+        CreditVoucher
+        Draft
+        MailTrf
+        TelTrf
+        ClearingVoucher
+        Credit
+        Debit
+        AccountClosed
+        CVT
+    End Enum
+
+    Public Enum VoucherTypesEnum
+        Transfer
+        Loan
+        Debit
+        ZeroBatchID
+        CashVoucher
+        Credit
+        Receipt
+        ReceivedCheque
+        ReceivedDraft
+        Voucher
+        IntRecFromSBMstVch
+        VchLoanRebateAdjust
+        VchTransferDeduction
+        Loan_Interest_INC
+        GeneralCredit
+        LoanRepayment
+        Loan_Interest_Party
+        Penal_Interest
+        LoanPayament
+        System
+        AutoTransferVoucher
+        CleaingTransferVoucherType
+        PaymentVoucher
+        BDAC
+        BISP
+        CardCharges
+        CreditVoucher
+        LoanCharges
+        DemandDraft
+        Cash_Voucher
+        BCCTT
+        Saving
+        OTHERSVOUCHER
+        BIDDEPOSIT
+        Pointer
+        HCVault
+        Cashier
+        FRANKING_CHARGES
+        Cash
+        MONEY_TRANSFER
+        TRAVELLER_CHEQUE
+        RECEIPTS_AND_PAYMENTS_VOUCHER
+        TOKEN
+        MATURED_DEPOSIT_COLLECTION
+        COLLECTION_AGENT_COMMISSION
+        Others
+        vtTransfer
+        NotSet
+        NEFT
+        RTGS
+        Clearing
+        CASH_INTEREST_CALC_CHARGES_VOUCHER
+        CashReceiptVoucher
+        InwardReturnClearingVoucher
+        OutwardClearingVoucher
+        BillPayable
+        CustomerCreditVoucher
+        BankCreditVoucher
+        InwardReturnClearingVoucherKsCoop
+        NonCBSCustomerAdvises_Cr
+        VoucherForCancelledCheques
+        SeniorCitizenWomenScheme_Cr
+        SeniorCitizenWomenScheme_Dr
+        RecoveryPayment
+        Electricity
+        SelfCheque
+        CashWithdrawal
+        InterBranchWithGLAccountEntry
+        CashNoteClearing
+        MetalsClearing
+        CashNotePayment
+        MetalsPayment
+        TransferDebit
+        LoanAdjustment
+        PaymentOrder
+        BCSN
+        RecurringDeposit
+        LoanDebit
+        ClearingPosting
+        Clg_Transfer
+        ClgDisb
+        RDInstl
+        LoanClgAchq
+        BCC_CR
+        LoanClgReversal
+        RDInstlReversal
+        Payment
+        Cash_Credit_Voucher
+        Clearing_Credit
+        VoucherPayment
+        CommemoriveDespatchReceipt
+        vtCommemoCustIsuueHoLost
+        ServiceLogVch
+        VT_COMMEMORATIVE_ISSUE_RETURN_HO
+        VchrDailyDeposit
+        Vchr_Journal_Credit
+        DailyCommCredit
+        VchrDailyDepCommSecAcnoCr
+        ReceiptVoucher
+        UncalledTransaction
+        LooseChequeWithdrawal
+        InwardClearing
+        BankersCheque
+        GovtReceipt
+        PayOrder
+        GiftCheque
+        UtilityPayment
+        IBITCredit
+        IBITDebit
+        LockerRent
+        SecondCredit
+        LoanPenalCredit
+        LoanInterestCredit
+        LoanChargesCredit
+        LoanDisbursement
+        LoanPenalDebit
+        LoanInterestDebit
+        LoanChargesDebit
+        LoanClosureDebit
+        PPFDeposit
+        PPFTransfer
+        PPFWithdrawal
+        TppTransfer
+        CashPensionPayment
+        ClearingPensionPayment
+        TransactionKAVACHpay
+        TransactionCash
+        SellInsurance
+        InwardClgCredit
+        InwardInwardClg
+        ReturnOutwardClg
+        PostalOrder
+        Telegraphic
+        DraftTelegraphicTransfer
+        Government
+        Utility
+        UtilityCharges
+        ContraVoucher
+        JournalVoucher
+        FundTransferDr
+        PostageCharges
+        Reversal
+        LooseBookPayment
+        MTT
+        MailTransfer
+        Fxr
+        ServiceBranchTransactions
+        ReIssue
+        IBITIssue
+        IBITResponse
+        trncustpistran
+        trnoutwardreturn
+        trnfccb
+        trnlongterm
+        trnpayorder
+        trnlragdr
+        trndd
+        trnfundtransferred
+        trnfundreceived
+        trninternalvch
+        FixedDepositConversion
+        FixedDepositRecurring
+        FixedDepositDuringDay
+        FixedDepositRenewal
+        FixedDepositClosure
+        R
+        Re
+        I
+        Im
+        JintTds
+        CTds
+        TDTDS
+        BIWRUDep
+        BIWLUDep
+        Deposit
+        SystemVoucher
+        CloseDeposit
+        MaturityWithdrawRenew
+        ADepWithCombWDV
+        PreMatureWithdraw
+        PartWithIntWithdraw
+        BulkDepWithCombine
+        CashDep
+        JVNOCR
+        CashPayment
+        CashRecInstallRec
+        TransferRecInstallRec
+        TDSServiceTaxDeduction
+        PartWithdraw
+        CashPreClosureAfterMaturity
+        CPCS
+        TrfVoucher
+        HOTrfVoucher
+        vtLockerTransaction
+        vtPensionPayment
+        NDCReject
+        InterestReceived
+        PenaltyReceived
+        ChargeReceived
+        RecoveryCancelAmtPaid
+        DueInstalmentPaid
+        PrincipleDisbursed
+        RecoveryDisbCancel
+        LoanRec
+        Loanac
+        ODAc
+        LoanReversalDebitVoucher
+        MiscChrgsVoucher
+        LoanReversalVoucher
+        TransferCredit
+        ROI_PRINCIPAL
+        BAI_PRINCIPAL
+        HP_PRINCIPAL
+        GENERAL_VOUCHER
+        PRINCIPAL_DISBURSEMENT
+        DISBURSEMENT_CHARGES
+        Inter_Branch_Clearning
+        Account_DR_Charges
+        Transfer_Voucher
+        Deposit_Voucher
+        LoanRecovery
+        RDOpening
+        RDInstallment
+        InterBranch
+        TDOpening
+        TDRenewal
+        TDInterestTransfer
+        TDClosure
+        RDClosure
+        TDPrematureClosure
+        eclearing
+        eibit
+        TDRDClosing
+        LoanInterestCollection
+        CollectionOverDue
+        OtherCreditForLoan
+        LoanSubInterestCollection
+        PPFInterestPayment
+        PPFLoanRepayment
+        PPFSubDeposit
+        PPFLoanDisbursment
+        MTTT_TransferPayment
+        MTTT_TransferReceipt
+        PayCommission
+        GovtPay
+        ThirdPartyPayment
+        EmpFamilyPension
+        SuperannuationPrt
+        PtrGold
+        PtrOther
+        TellCashPayment
+        JournalCreditTran
+        ePayOrder
+        eTransfer
+        eTDInterestPayable
+        Checkpoint
+        NRETransaction
+        PensionCashPayment
+        PensionXferPayment
+        PIS
+        CPCSTransaction
+        cpcsCashPayment
+        CashTransaction
+        NostroCharges
+        AccountClosing
+        AccountInterestPayment
+        AccountPremature
+        AccountPartWithdrawal
+        AccountTransferToDemandLoan
+        AccountCurrentDeposit
+        AccountNoticePayment
+        AccountInstallment
+        AccountFDRD
+        AccountTax
+        AccountPartPayment
+        AdjWithdrawal
+        AccountLoanAdjustment
+        NRI
+        CPCSCheque
+        CPCSTransfer
+        InternalPayment
+        InternalReceipt
+        Charges
+        BackDatedVoucherType
+        DailyDepositPurpose
+        DailyDepositIntRevBackDated
+        MOFJV
+        ClosingTypeATM
+        TDClosing
+        RDAgentComm
+        RDInstallmentPayment
+        None
+        CashDeposit
+        CashDeposit_Multiple
+        CancelVoucher
+        SavingsReceipt
+        CurrentPayment
+        DepositReceipt
+        GeneralReceipt
+        GeneralPayment
+        CommissionAndExchangeReceipt
+        DtahKharchPayment
+        UnclaimedDeposittoGhatak
+        TodInterestRecovery
+        ComputerCharges
+        CashReceipt
+        PettyCashPayment
+        PettyCashReceipt
+        PettyJrnl
+        PpfInterestCredit
+        PpfInterestDebit
+        PpfClosurePayment
+        PpfClosureReceipt
+        CollectionDelete
+        CollectedPenalOd
+        InterestPenalOd
+        LoanAditionsDebit
+        LoanAdditionsCredit
+        LoanInterestRecovery
+        LoanInterestWaved
+        LoanOverDueAddition
+        LoanInterestTransferToOverDue
+        LoanOverDueDueRepayment
+        LoanInsuranceOutstadingDebit
+        OverdraftDisburseMent
+        OverDraftNPATransfer
+        ProcessingFeeDebit
+        ProcessingFeeCredit
+        DEPOSITRECOVERY
+        ClearingDebit
+        ClearingCredit
+        ExchangeTransactions
+        DepositUnclaimedVoucher
+        Term_Deposit_RD
+        Term_Deposit_Cash_Withdrawal
+        Term_Deposit_Withdrawal_With_Int_Transfer_To_Sb
+        Term_Deposit_Withdrawal_with_Interest_transfer_To_SB_TDS
+        Cumulative_Deposits_Premature_Withdrawal_with_tds
+        Term_Deposit_Interest_Payment_With_TDS
+        Term_Deposit_Interest_Payment
+        Term_Deposit_Premature_Transfer_to_SB
+        Certificate_Of_Deposit_Premature_Withdrawal_with_tds
+        Term_Deposit_Cash_Deposit
+        Cumulative_DPT_Interest_Accrued
+        Term_Deposit_Interest_Provision
+        Term_Deposit_Transfer_Deposit
+        Term_Deposit_Maturity_Transfer
+        Term_Deposit_Interest_Transfer_to_SB
+        Cumulative_Deposite_Interest_Payment_with_tds
+        Term_Deposit_Renewal
+        MIS_Deposits_Premature_Withdrawal_with_tds
+        HOPayment
+        CUSTODIAN_COMM
+        DebitConsolidated
+        TotalAmount
+        InterestPayment
+        OrderPurchase
+        DraftPayment
+        MTSOPurchase
+        MTSOPayment
+        Ecs_Lcp
+        Loan_Credit
+        GoldOrnamentDr
+        GoldOrnamentCr
+        YearlyPurchase
+        MPBS_Reimbersement
+        BKCCS_Udhaar
+        BKCCS_NijMasodaVikri
+        VKP_RECEIPT
+        VKP_PMT
+        FDR_CLOS_INT
+        CPCS_TRAN
+        BankOverdraft
+        Debit_Reversal
+        RecPayId
+        Auto
+        Contra
+        NormalTJV
+        BRICS
+        ICBS
+        CA
+        Self
+        HO
+        InterestPayCreDisperseVoucher
+        InterestPayableContraVoucher
+        DDS
+        RD
+        PCWith2BrS
+        AnyReport
+        GeneralVoucher
+        BalanceSheet
+        Interest
+        TDTransfer
+        RDAQMTI
+        Journal
+        Other
+        BankCommisionVoucher
+        DD_Commission
+        IntApplInRecon
+        IntPaid
+        Smch
+        JV
+        CB
+        CadVoucherType
+        TransfertoAccount
+        ReceiptalaccountofCash
+        InterestPaidoninvestments
+        CancelSqrOffBrGWC
+        CancelNewCashFromHO
+        TransactionVoucher
+        VchTypeContra
+        Savings
+        FixedDeposit
+        BankGuarantee
+        BankGuaranteeMarginChange
+        VTIBCRealisation
+        VTLetterOfCreditAcCancel
+        SystemGenerated
+        GLTransfer
+        MiscTrn
+        LoanProcessingCharges
+        enmVTTransferClearingVoucher
+        enmVTCashDeposit
+        LoanRebate
+        BC
+        LoanSubsidy
+        eGeneralVoucher
+        PayVoucher
+        Lot_Received
+        Lot_Merged
+        LotSend
+        Int7Effect
+        vcFDClosed
+        vcTDClosed
+        FDChequeInterestPayment
+        Normal
+        enuCash
+        enVoucher
+        OBCCredit
+        OCCCredit
+        CashLedger
+        TransferLedger
+        CorrectnCtrlLdgr
+        CreditVouchers
+        DebitVouchers
+        CashCreditRecovery
+        ExForeignCurrencyReceiptPayment
+        TransferVoucher
+        ServiceChargesRemCancel
+        ServiceChargesRemRevalidat
+        ServiceChargesRemDuplicate
+        bothVchAllowed
+        Rec_Pay_ContraVch
+        Rec_Pay_DebitVoucher
+        PuklaVoucher
+        RDVoucher
+        IBCreditVoucher
+        IBCreditWithdrawalVoucher
+        IBDebitWithdrawalVoucher
+        vtfDPositSubstitution
+        vtfContra
+        vtfPAIDVoucher
+        vtfDDVoucher
+        vtfRenewalVoucher
+        vtfCashVoucher
+        eTransferVoucher
+        DepositPayment
+        PAYMENTTOACCOUNT
+        PAYORDERISSUE
+        PAYMENTTOLOCKER
+        TT
+        DDPO
+        INTERBRANCCRED
+        INTERBANKRTGSDRAFTISSUE
+        StopPaymentCharges
+        ReversalCharges
+        TDSDiffVch
+        TDSReversalVch
+        BuyDrafts
+        FdIntPaymentReversal
+        FdIntPayment
+        FdConversion
+        ReverseDepTransferDebit
+        ReverseChequeDebit
+        CashCredit
+        ReverseDepTransferCredit
+        ReverseChequeCredit
+        TransactionReversal
+        JournalVoucherCredit
+        ATMOutClearing
+        SingleDebitPayOrder
+        MiscVoucher
+        VAT
+        ReverseEntry
+        TransferIn
+        JournalVouchear
+        CommemorativeStockReceivedEntry
+        Local_Shroff
+        BankVoucher
+        enmVoucherPayment
+        ClearingVoucher
+        SpeedClearingReceipt
+        SpeedClearingPayment
+        ChequeReturnReceipt
+        BookingReleaseReceipt
+        ExpiryReceipt
+        FundTransfer
+        JV_InterestReceivableCompounding
+        TP_OD_InterestPayable
+        TP_InterestPayable_PM
+        vbTransferDebit
+        vbLoanRecovery
+        vbSystemIntFree
+        vbChargesByTransfer
+        vbSystemCharges
+        vbPartyInterest
+        vbPanelInterest
+        vbChargesEffect
+        GLCredit
+        GLDebit
+        CashCrAsBankOrCustUI
+        LnAccountCr
+        RDInstalmentCollection
+        LN
+        PO
+        [IN]
+        CO
+        REBO
+        SPCO
+        DD
+        vtSTDClosing
+        vtSTDDisbursementInterest
+        vtPayment
+        vtCreditAdvices
+        vtFixedDeposit
+        vtOverdueFDClosing
+        vtRDInstallmentPayable
+        vtOverdueLoanRecovery
+        vtCreditBILLSBOBC
+        CRTransfer
+        TransferChallan
+        CreditReceiptVoucher
+        GovtCollection
+        HOTrans
+        MT
+        UtilityCollection
+        OpenDD
+        OpenTC
+        MTReceipt
+        MTPayment
+        MTAdviceReversal
+        InstrumentSales
+        InstruClearingChrg
+        DraftGenerationTrn
+        DraftTrn
+        DraftPaymentTrn
+        TravellersCheque
+        BCTCTrn
+        IBTrn
+        ibitcom
+        RecoverLoans
+        RecoveryLoans
+        DemandDrafts
+        PayOrders
+        GovtFAExpenses
+        SBFAEmi
+        CashPayment_Multiple_Dr
+        ClearingPayment_Multiple
+        Fixed_Dep_Cr
+        Reinvestment
+        Intt_Credit
+        Reinvestment_Principal
+        Fixed_Dep_Intt_Cr
+        FDCumInttTransferInSB
+        NA
+        ExcessInterestReversal
+        PrematureWithdrawal
+        MaturedDepositPayment
+        DailyDepositPayment
+        NARRATION
+        RemittanceGeneration
+        DailyDepositRenewal
+        ChargesRecover
+        BCPO
+        LOCKER_RENEWAL
+        vtLocker
+        vtOthers
+        Cash_Deposit_by_Drawee
+        IR_Returned_Charges
+        StandardVoucher
+        LoanEIRealisationReversal
+        LoanEIDueReversal
+        LoanEIOSReversal
+        LoanEISancReversal
+        LoanOSPaymentReversal
+        LoanDisbursementReversal
+        ReceiptLoanRepay
+        LoanByCashTransfer
+        JournalForeclosure
+        LoanDebitIntCancellation
+        LoanDebitPenalCancellation
+        LoanDebitChargesCancellation
+        LoanPrincipleReversalVoucher
+        LoanDisbursementVoucher
+        InherentVoucherType
+        LoanChargesVoucher
+        GenDebit
+        SystemFD
+        CashOBLoanEntry
+        ContraLoanRepayment
+        DrMarginMoneLoanEntry
+        LoanServiceChargesEntry
+        LoanPenalChargesEntry
+        CrMarginMoneyLoanEntry
+        PostageChargesEntry
+        PenalInterestChargesEntry
+        RDInstalmentDelete
+        RDReceived
+        SundryPayment
+        FDRDInstallment
+        TDSDeposit
+        DividendWarrant
+        InstrmntMatureCredit
+        InterestWarrant
+        MIS_Adj
+        RD_Adj
+        InstrMaturity
+        auto_IntPayCr
+        ServTaxVch
+        SBCCessVch
+        LooseChequeKhata
+        TDReceipt
+        VR_VoucherPayment
+        cLoanDisbursement
+        cDebitAdvice
+        cLoanReceipt
+        SalaryDisbursalVoucher
+        FDRInterestPayment
+        LoanRepayConcession
+        LoanRepayConcessionPenal
+        LoanRepayConcessionCharges
+        LoanRepayRev
+        LoanRepay
+        LoanDisbursementRev
+        Basic
+        DebitVoucher
+        TellerAccountVchr
+        Accept_Demand_Draft
+        Matured_Result_Sheet
+        Matured_Result_Sheet_RfndCommPost
+        vchPayOrderClaimPayment
+        vchMaturityPayment
+        vchTransferToOtherBranch
+        vchDeathClaimAgainPayOrder
+        vchPaySlip
+        vchIntAdvice
+        vchPartialMatured
+        vchClosureDuePayment
+        vchInstallmentPayment
+        vchInterestTaxPayment
+        vchPartialWithdrawal
+        vchInterestApplicationWithdrawal
+        vchAdhocWithdrawal
+        ClosureCash
+        ClosureTransfer
+        ClosureAdjAmtToAdvAcc
+        LoanCreationByTransfer
+        BankersChequeIssue
+        PPFDepositIssue
+        PPFDDDepositIssue
+        LoanDisbursementMortgage
+        GeneralCharges
+        Adjustment
+        IncomeLeak
+        CPCSPurchase
+        CPCSRedemption
+        Voucher_Daily_Deposit_Memo_Payment
+        Voucher_Journal
+        Voucher_Service_Charge
+        Voucher_Transfer
+        cNotSet
+        cCRVoucher
+        CashDepositPost
+        ContraCredit
+        adjustments
+        SelfDeposit
+        PrimaryRepayment
+        EstimatedRepayment
+        NormalRepayment
+        InstallRepayment
+        ExceptionalRepayment
+        EmergentRepayment
+        ChequeRepayment
+        ChradiRepayment
+        LoanIssue
+        InterestGeneration
+        vchRecurringDepositInstalment
+        vchFixedDeposit
+        vchFixedDepositPartWithdrawal
+        vchFixedDepositInstalment
+        vchFixedDepositInstalmentPartWithdrawal
+        vchDepositMaturity
+        vchFixedDepositPartWithdrawalC
+        vchRecurringDepositPartWithdrawal
+        vchCumulativeDepositWithdrawal
+        vchCumulativeDeposit
+        vchCashDepositMachineDeposits
+        vchInterestPayable
+        vchLnDepIntersetPayable
+        vchInterestTDS
+        vchInterestPayment
+        vchMoneyBackPayment
+        gVchHODraftPayment
+        gVchGenericVoucher
+        gVchPayOrderPayment
+        gVchDraftPayment
+        gVchIBITPayment
+        gVchIBITReversal
+        gVchICCPayment
+        gVchBulkPayment
+        gVchBLInterestServiced
+        gVchBLInterestCharged
+        gVchBLInterestReversal
+        gVchBLPartialPayment
+        gVchBLPrincipalReversal
+        gVchBLServicingReversal
+        gVchARBReleasePayment
+        gVchFDIPayment
+        gVchDailyFDIPayment
+        gVchGovt
+        gVchUtilityVoucher
+        gVchLockerRentPay
+        gVchBLPrincipalRepayment
+        PayOrderCancel
+        PayOrderPayment
+        DDCancel
+        DDVoucher
+        BCVoucher
+        BreakDepositPenal
+        Remittance
+        LockerPenal
+        Installment
+        FixedDepositPaid
+        RecurringDepositPaid
+        DailyDepositpaid
+        Installmentreceived
+        TransferToRD
+        DailyDepositcreated
+        RecurringDepositCreated
+        PPFDepositTransfer
+        PPFLoanRecd
+        PPFLoanIntRecd
+        PPFLoanAdvance
+        PPFLoanInterestPmt
+        PPFDepositWithdrawal
+        NonCustomer
+        DepositTransferToVoucher
+        WithdrawalTransferFromVoucher
+        AdvicePayment
+        TransferFromVoucher
+        PPCommuted
+        PPCOMMUTEDCREDIT
+        Locker
+        Collection
+        TellerGL
+        SCHEMEInstallment
+        FTSpecialFixedDeposite
+        FTRecurringDepositePay
+        FTDailyDepositPay
+        JVDailyInstalReceived
+        JVRecurringInstalReceived
+        JVDepositeInt
+        FTDailyDepositOpen
+        JVFTBankToDeposit
+        vLoanAdvRecoverD
+        vLoanPreclosing
+        vLoanSubsidy
+        vConsolidtFromCR
+        vConsolidtFromDR
+        vTDDepositScheme
+        vRDs
+        vCustPIS
+        vDDIsuue
+        vreversalDDissue
+        vIBIT
+        vCash
+        CashDepositSlip
+        NonCash
+        LoanInstallment
+        PenalReceived
+        ChargesReceived
+        LnAddlSilentInt
+        LoanDisbursment
+        DrORCr
+        PtrCommCash
+        TellerClosingCashTfr
+        VchType_ContraCash
+    End Enum
+
+    Public Enum WanConnectionEnum
+        Disconnected
+        No
+        WANNotConnected
+        No_Wan_Connection
+    End Enum
+
+    Public Enum WithdrawalInterestCalcEnum
+        WithInterest
+    End Enum
+
+    Public Enum YesNo
+        cYes
+        No
+        Yes
+    End Enum
+
+    Public Enum YesNoEnum
+        Yes
+        Yes_
+        No
+    End Enum
+
+    Public Enum YesNoTypeEnum
+        Yes
+    End Enum
+
+    Public Enum YesOrNo
+        Yes
+    End Enum
+
+    Public Enum YNEnum
+        Yes
+    End Enum
+
+End Class
