@@ -7,7 +7,7 @@ Imports Solroza.Banking.CBS.Functions
 Imports Solroza.Banking.CBS.Data
 
 Partial Public Class bDailyTransactions
-    Inherits Solroza.Banking.CBS.Common.BusinessCommon
+    Inherits Solroza.Banking.CBS.CBSProc.BusinessCommon
     'Data structure for class bDailyTransactions
 
     'Data structure for collection rsMain
@@ -108,9 +108,9 @@ Partial Public Class bDailyTransactions
             End With
 
         Catch ex As Exception
-            ' Rethrows through VSTLError with the procedure and module names, so callers see where
+            ' Rethrows through LANVOVEXError with the procedure and module names, so callers see where
             ' the load failed.
-            Throw VSTLError(ex, lc_strProcName, g_modName)
+            Throw LANVOVEXError(ex, lc_strProcName, g_modName)
         End Try
 
     End Sub

@@ -222,7 +222,7 @@ Public Class bFDInterestRate
                 Flag = IIf(IsDBNull(.Rows(0)("Flag")), 0, .Rows(0)("Flag"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -263,7 +263,7 @@ Public Class bFDInterestRate
             If ModifiedOn = #12:00:00 AM# Then dr("ModifiedOn") = DBNull.Value Else dr("ModifiedOn") = ModifiedOn
             dr("Flag") = IIf(Flag = 0, DBNull.Value, Flag)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -284,7 +284,7 @@ Public Class bFDInterestRate
             End If
             objDFixed = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -301,7 +301,7 @@ Public Class bFDInterestRate
             GetInterestRate = objDFDIntRate.GetInterestRate(iPattern, vDepDate, CrDepAmt, iDays, iMonth, pblnGetPrematureRate)
             objDFDIntRate = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetInterestRate", g_modName)
+            Throw LANVOVEXError(ex, "GetInterestRate", g_modName)
         End Try
     End Function
 
@@ -315,7 +315,7 @@ Public Class bFDInterestRate
             GetDailyDepositInterestRate = objDFDIntRate.GetDailyDepositInterestRate(iPattern, CDate(vDepDate))
             objDFDIntRate = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDailyDepositInterestRate", g_modName)
+            Throw LANVOVEXError(ex, "GetDailyDepositInterestRate", g_modName)
         End Try
     End Function
 
@@ -330,7 +330,7 @@ Public Class bFDInterestRate
             GetMaxRateForOpenEndedFD = objDFDIntRate.GetMaxRateForOpenEndedFD(iPattern, CDate(vDepDate), CrDepAmt)
             objDFDIntRate = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMaxRateForOpenEndedFD", g_modName)
+            Throw LANVOVEXError(ex, "GetMaxRateForOpenEndedFD", g_modName)
         End Try
     End Function
 
@@ -344,7 +344,7 @@ ByRef CrDepAmt As Decimal, ByRef iDays As Short, ByRef iMonth As Short, ByVal pI
                 CrDepAmt, iDays, iMonth, pIntDate)
             objDFDIntRate = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFloatIntRate", g_modName)
+            Throw LANVOVEXError(ex, "GetFloatIntRate", g_modName)
         End Try
     End Function
 
@@ -425,7 +425,7 @@ ByRef CrDepAmt As Decimal, ByRef iDays As Short, ByRef iMonth As Short, ByVal pI
             objDFD = Nothing
             InsertUpdateRecord = Success1
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -436,7 +436,7 @@ ByRef CrDepAmt As Decimal, ByRef iDays As Short, ByRef iMonth As Short, ByVal pI
             GetUserDefinedList = objDFD.GetUserDefinedList()
             objDFD = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUserDefinedList", g_modName)
+            Throw LANVOVEXError(ex, "GetUserDefinedList", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -463,7 +463,7 @@ ByRef CrDepAmt As Decimal, ByRef iDays As Short, ByRef iMonth As Short, ByVal pI
             dt1 = Nothing
             objDFD = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckRequest", g_modName)
+            Throw LANVOVEXError(ex, "CheckRequest", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -478,7 +478,7 @@ ByRef CrDepAmt As Decimal, ByRef iDays As Short, ByRef iMonth As Short, ByVal pI
             If dt.Rows.Count = 0 Then Return Nothing
             GetCurrentPatternList = dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCurrentPatternList", g_modName)
+            Throw LANVOVEXError(ex, "GetCurrentPatternList", g_modName)
         Finally
             dt = Nothing
             objDFD = Nothing
@@ -545,7 +545,7 @@ ByRef CrDepAmt As Decimal, ByRef iDays As Short, ByRef iMonth As Short, ByVal pI
             dt = Nothing
             objDFD = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRateListByAuto", g_modName)
+            Throw LANVOVEXError(ex, "GetRateListByAuto", g_modName)
         End Try
     End Function
     Public Function GetRateListByPatternNo(ByVal pPatternNo As Integer, ByVal pWorkingDate As Object) As DataTable
@@ -555,7 +555,7 @@ ByRef CrDepAmt As Decimal, ByRef iDays As Short, ByRef iMonth As Short, ByVal pI
             objDFD = New dFDInterestRate
             GetRateListByPatternNo = objDFD.GetRateListByPatternNo(pPatternNo, pWorkingDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRateListByPatternNo", g_modName)
+            Throw LANVOVEXError(ex, "GetRateListByPatternNo", g_modName)
         End Try
     End Function
 
@@ -729,7 +729,7 @@ ByRef CrDepAmt As Decimal, ByRef iDays As Short, ByRef iMonth As Short, ByVal pI
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", g_modName)
+            Throw LANVOVEXError(ex, "RecordChanges", g_modName)
         Finally
             ' objHist is cleared after every call, so a history object assigned by the caller
             ' is dropped and a new one is created on the next call.

@@ -65,7 +65,7 @@ Partial Public Class bNpaCal
             End With
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateIntInd3Vouchers", g_modName)
+            Throw LANVOVEXError(ex, "GenerateIntInd3Vouchers", g_modName)
         Finally
             objVoucher = Nothing : dtParameter = Nothing
         End Try
@@ -79,7 +79,7 @@ Partial Public Class bNpaCal
             Return CustomerOthAcNPAMarking(pWorkingDate, pOpr, pIndicator)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CallCustOthAcMarking", g_modName)
+            Throw LANVOVEXError(ex, "CallCustOthAcMarking", g_modName)
         End Try
     End Function
 
@@ -243,7 +243,7 @@ Partial Public Class bNpaCal
 
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "CustomerOthAcNPAMarking", g_modName)
+            Throw LANVOVEXError(ex, "CustomerOthAcNPAMarking", g_modName)
         Finally
             dtNPA = Nothing : objNPACalAmount = Nothing : objNPAParameter = Nothing : objNPAReasonParameter = Nothing
         End Try
@@ -304,7 +304,7 @@ Partial Public Class bNpaCal
 
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkAmountReceivedForNPAAc", g_modName)
+            Throw LANVOVEXError(ex, "MarkAmountReceivedForNPAAc", g_modName)
         Finally
             objNpaCal = Nothing : objNPAProv = Nothing : objNpaProvMst = Nothing
         End Try
@@ -391,7 +391,7 @@ Partial Public Class bNpaCal
             Next
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateRecMarkInIntMst", g_modName)
+            Throw LANVOVEXError(ex, "UpdateRecMarkInIntMst", g_modName)
         Finally
             objInterestMaster = Nothing : dtMaturity = Nothing
         End Try

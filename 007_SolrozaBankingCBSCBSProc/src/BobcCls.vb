@@ -34,7 +34,7 @@ Partial Public Class bobc
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetRecOnBrChqNo", g_modName)
+            Throw LANVOVEXError(ex, "fGetRecOnBrChqNo", g_modName)
         Finally
             lDataAccessOBC = Nothing
         End Try
@@ -56,7 +56,7 @@ Partial Public Class bobc
             ' True is returned even when no record was found and nothing was updated.
             fMarkAsIBCRecInOBC = True
         Catch ex As Exception
-            Throw VSTLError(ex, "fMarkAsIBCRecInOBC", g_modName)
+            Throw LANVOVEXError(ex, "fMarkAsIBCRecInOBC", g_modName)
         Finally
             lDataAccessOBC = Nothing
         End Try
@@ -124,7 +124,7 @@ Partial Public Class bobc
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ValidateLimit", g_modName)
+            Throw LANVOVEXError(ex, "ValidateLimit", g_modName)
         End Try
     End Function
 
@@ -168,7 +168,7 @@ Partial Public Class bobc
             CheckOprSprLevels = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckOprSprLevels", g_modName)
+            Throw LANVOVEXError(ex, "CheckOprSprLevels", g_modName)
         Finally
             lUser = Nothing
         End Try

@@ -59,7 +59,7 @@ Partial Public Class BusinessCommon
             End If 'if value is -ve convert into -ve
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RoundOff", "BusinessCommon")
+            Throw LANVOVEXError(ex, "RoundOff", "BusinessCommon")
         End Try
     End Function
 
@@ -84,7 +84,7 @@ Partial Public Class BusinessCommon
                     End If
                 End If
             Catch ex As Exception
-                Throw VSTLError(ex, "gUserName", "BusinessCommon")
+                Throw LANVOVEXError(ex, "gUserName", "BusinessCommon")
             End Try
         End Get
     End Property 'get user name
@@ -154,7 +154,7 @@ Partial Public Class BusinessCommon
             RstParam = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ValidStartCheqBookNo", "BusinessCommon")
+            Throw LANVOVEXError(ex, "ValidStartCheqBookNo", "BusinessCommon")
         End Try
     End Function
 
@@ -182,7 +182,7 @@ Partial Public Class BusinessCommon
                 ACno = AcnoID - lngBranchCode - Accounts
                 Return ACno
             Catch ex As Exception
-                Throw VSTLError(ex, "gAccountNumber", "BusinessCommon")
+                Throw LANVOVEXError(ex, "gAccountNumber", "BusinessCommon")
             End Try
 
         End Get
@@ -210,7 +210,7 @@ Partial Public Class BusinessCommon
             Next
             Return Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "CopyUIRsToDBRs", "BusinessCommon")
+            Throw LANVOVEXError(ex, "CopyUIRsToDBRs", "BusinessCommon")
         End Try
     End Function
 
@@ -284,7 +284,7 @@ Partial Public Class BusinessCommon
             Next
             Return strError
         Catch ex As Exception
-            Throw VSTLError(ex, "IsAcNosOfSameCustomer", "BusinessCommon")
+            Throw LANVOVEXError(ex, "IsAcNosOfSameCustomer", "BusinessCommon")
         Finally
             RstAcDetail = Nothing
             dsAcds = Nothing
@@ -310,7 +310,7 @@ Partial Public Class BusinessCommon
         Catch ex As Exception
             rs = Nothing
             ds = Nothing
-            Throw VSTLError(ex, "GetAcNameForACNo", "BusinessCommon")
+            Throw LANVOVEXError(ex, "GetAcNameForACNo", "BusinessCommon")
         End Try
     End Function
 
@@ -410,7 +410,7 @@ Partial Public Class BusinessCommon
         Dim resourceManager As System.Resources.ResourceManager
         Try
             ' A blank or whitespace key is rejected before any lookup and leaves wrapped by
-            ' VSTLError.
+            ' LANVOVEXError.
             If String.IsNullOrEmpty(Key) OrElse Key.Trim.Length = 0 Then
                 Throw New ArgumentNullException("Key", "Key can not be blank.")
             End If
@@ -445,7 +445,7 @@ Partial Public Class BusinessCommon
 
             Return returnValue.Trim
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBusinessMessage", "BusinessCommon")
+            Throw LANVOVEXError(ex, "GetBusinessMessage", "BusinessCommon")
         Finally
             ' resourceManager is still unset when the key check throws, so it is tested before
             ' release.
@@ -515,7 +515,7 @@ Partial Public Class BusinessCommon
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "AddRecToIncomeLekage", "BusinessCommon")
+            Throw LANVOVEXError(ex, "AddRecToIncomeLekage", "BusinessCommon")
         End Try
     End Function
 
@@ -548,7 +548,7 @@ Partial Public Class BusinessCommon
             End If
             Return False
         Catch ex As Exception
-            Throw VSTLError(ex, "AreOldDateNewDateDiffer", "BusinessCommon")
+            Throw LANVOVEXError(ex, "AreOldDateNewDateDiffer", "BusinessCommon")
         End Try
     End Function
 

@@ -34,7 +34,7 @@ Partial Public Class BusinessCommon
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "IsQuarterEndDate", "BusinessCommon")
+            Throw LANVOVEXError(ex, "IsQuarterEndDate", "BusinessCommon")
 
         End Try
 
@@ -217,7 +217,7 @@ Partial Public Class BusinessCommon
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GenerateRemitPaybleVoucher", "BusinessCommon")
+            Throw LANVOVEXError(ex, "GenerateRemitPaybleVoucher", "BusinessCommon")
 
         Finally
 
@@ -413,7 +413,7 @@ Partial Public Class BusinessCommon
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "ApplyDebitInterestTillDate", "BusinessCommon")
+            Throw LANVOVEXError(ex, "ApplyDebitInterestTillDate", "BusinessCommon")
 
         Finally
 
@@ -461,7 +461,7 @@ Partial Public Class BusinessCommon
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "ApplyDebitInterestTillDateFORBMA", "BusinessCommon")
+            Throw LANVOVEXError(ex, "ApplyDebitInterestTillDateFORBMA", "BusinessCommon")
 
         Finally
 

@@ -256,7 +256,7 @@ Partial Public Class BusinessCommon
         Catch ex As Exception
             ' Any exception is rethrown wrapped with the method and class name. No voucher or
             ' balance written before the failure is reversed here.
-            Throw VSTLError(ex, "GenerateLoanChgRecPayVoucher", "BusinessCommon")
+            Throw LANVOVEXError(ex, "GenerateLoanChgRecPayVoucher", "BusinessCommon")
         Finally
             objAcMast = Nothing
             objAcType = Nothing

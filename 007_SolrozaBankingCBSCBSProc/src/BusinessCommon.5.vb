@@ -447,7 +447,7 @@ Partial Public Class BusinessCommon
         Catch ex As Exception
             ' Errors are wrapped with the method and file name and rethrown. Vouchers already
             ' posted in this call are not reversed here.
-            Throw VSTLError(ex, "GenerateInterestRecPayVoucher", "BusinesCommon")
+            Throw LANVOVEXError(ex, "GenerateInterestRecPayVoucher", "BusinesCommon")
         Finally
             objCVout = Nothing
             objActype = Nothing

@@ -779,7 +779,7 @@ Partial Public Class BusinessCommon
         Catch ex As Exception
             ' Every failure, including a malformed detail string, is rethrown wrapped. Vouchers
             ' posted before the failure are not reversed in this method.
-            Throw VSTLError(ex, "GenerateInterestRecPayVoucher", "BusinesCommon")
+            Throw LANVOVEXError(ex, "GenerateInterestRecPayVoucher", "BusinesCommon")
         Finally
             objAccMaster = Nothing
             objAcType = Nothing

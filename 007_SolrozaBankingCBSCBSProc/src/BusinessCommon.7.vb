@@ -75,7 +75,7 @@ Partial Public Class BusinessCommon
             End If
             Return decRebatAmount
         Catch ex As Exception
-            Throw VSTLError(ex, "CalculateCurrentRebat", "BusinesCommon")
+            Throw LANVOVEXError(ex, "CalculateCurrentRebat", "BusinesCommon")
         Finally
             objLoanRebatpara = Nothing
             ' The early returns reach Finally before the table is loaded, hence the Nothing check.
@@ -117,7 +117,7 @@ Partial Public Class BusinessCommon
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "sSaveDailyTrn", "BussinessCommon")
+            Throw LANVOVEXError(ex, "sSaveDailyTrn", "BussinessCommon")
         Finally
             ' Only the local copy of the reference is cleared; the caller keeps the same object
             ' and reuses it for its next leg.
@@ -391,7 +391,7 @@ Partial Public Class BusinessCommon
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "subGenVoucher", "BusinessCommon")
+            Throw LANVOVEXError(ex, "subGenVoucher", "BusinessCommon")
         Finally
             objDaily = Nothing
         End Try

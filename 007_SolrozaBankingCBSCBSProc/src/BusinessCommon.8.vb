@@ -188,7 +188,7 @@ ExitHandler:
         Catch ex As Exception
             ' Any error is wrapped with the method and class name and rethrown, so a failure
             ' inside Try never comes back as False.
-            Throw VSTLError(ex, "GenerateInterestRecPayVoucherFORAB", "BusinesCommon")
+            Throw LANVOVEXError(ex, "GenerateInterestRecPayVoucherFORAB", "BusinesCommon")
         Finally
             objAc = Nothing
             objAcType = Nothing
@@ -300,7 +300,7 @@ ExitHandler:
 ExitHandler:
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLoanRepayForReverseReceivableInterest", "")
+            Throw LANVOVEXError(ex, "GetLoanRepayForReverseReceivableInterest", "")
         Finally
             objDLnDetails = Nothing
         End Try

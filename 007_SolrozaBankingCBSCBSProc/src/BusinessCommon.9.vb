@@ -218,7 +218,7 @@ Partial Public Class BusinessCommon
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "subGenVoucherFORAB", "BusinessCommon")
+            Throw LANVOVEXError(ex, "subGenVoucherFORAB", "BusinessCommon")
         Finally
             objdailytrn = Nothing
         End Try
@@ -273,7 +273,7 @@ Partial Public Class BusinessCommon
             Return decNetInt
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CalculateDebitInterestTillDate", "BusinessCommon")
+            Throw LANVOVEXError(ex, "CalculateDebitInterestTillDate", "BusinessCommon")
         Finally
             objLoanInt = Nothing
         End Try
@@ -301,7 +301,7 @@ Partial Public Class BusinessCommon
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "IsQuarterEndDate", "BusinessCommon")
+            Throw LANVOVEXError(ex, "IsQuarterEndDate", "BusinessCommon")
 
         End Try
     End Function
@@ -337,7 +337,7 @@ Partial Public Class BusinessCommon
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetLastQuarterDate", "BusinessCommon")
+            Throw LANVOVEXError(ex, "GetLastQuarterDate", "BusinessCommon")
 
         End Try
 
@@ -369,7 +369,7 @@ Partial Public Class BusinessCommon
             End If
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetFinYearQuarterNumber", "BusinessCommon")
+            Throw LANVOVEXError(ex, "GetFinYearQuarterNumber", "BusinessCommon")
 
         End Try
 
@@ -405,7 +405,7 @@ Partial Public Class BusinessCommon
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetQuarterStEnDate", "BusinessCommon")
+            Throw LANVOVEXError(ex, "GetQuarterStEnDate", "BusinessCommon")
 
         End Try
 
@@ -420,7 +420,7 @@ Partial Public Class BusinessCommon
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsGLPLAccount", "BusinessCommon")
+            Throw LANVOVEXError(ex, "IsGLPLAccount", "BusinessCommon")
         End Try
     End Function
     ''' <summary>
@@ -435,7 +435,7 @@ Partial Public Class BusinessCommon
             Return objGLPL.IsNonMoneytaryGLPLAccount(pAcNo)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsNonMoneytaryGLPLAccount", "BusinessCommon")
+            Throw LANVOVEXError(ex, "IsNonMoneytaryGLPLAccount", "BusinessCommon")
         End Try
     End Function
 

@@ -37,7 +37,7 @@ Partial Public Class BusinessCommon
 
             Return strAllRowsString
         Catch ex As Exception
-            Throw VSTLError(ex, "GetStrings", "BusinessCommon")
+            Throw LANVOVEXError(ex, "GetStrings", "BusinessCommon")
         End Try
 
     End Function
@@ -69,7 +69,7 @@ Partial Public Class BusinessCommon
                 objAccountName = New Solroza.Banking.CBS.CBSData.dAccounts
                 Return objAccountName.GetOnlyAcName(dAcnoID)
             Catch ex As Exception
-                Throw VSTLError(ex, "gAccountName", "BusinessCommon")
+                Throw LANVOVEXError(ex, "gAccountName", "BusinessCommon")
             Finally
                 objAccountName = Nothing
             End Try
@@ -104,7 +104,7 @@ Partial Public Class BusinessCommon
                 Return dt.Rows(0)("BaseType")
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "gBaseTypeByAcType", "BusinessCommon")
+            Throw LANVOVEXError(ex, "gBaseTypeByAcType", "BusinessCommon")
         End Try
     End Function
 
@@ -149,7 +149,7 @@ Partial Public Class BusinessCommon
                     Return 99
                 End If
             Catch ex As Exception
-                Throw VSTLError(ex, "gPassingLevel", "BusinessCommon")
+                Throw LANVOVEXError(ex, "gPassingLevel", "BusinessCommon")
             End Try
         End Get
     End Property
@@ -207,7 +207,7 @@ Partial Public Class BusinessCommon
             End If
             Return retAmt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLevelLimit", "BusinessCommon")
+            Throw LANVOVEXError(ex, "GetLevelLimit", "BusinessCommon")
         Finally
             userBiz = Nothing
             passingLevelBiz = Nothing
@@ -220,7 +220,7 @@ Partial Public Class BusinessCommon
             customers = New Solroza.Banking.CBS.CBSData.dCustomer
             Return customers.GetCustomerName(pCustNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "gCustomerName", "BusinessCommon")
+            Throw LANVOVEXError(ex, "gCustomerName", "BusinessCommon")
         Finally
             customers = Nothing
         End Try
@@ -232,7 +232,7 @@ Partial Public Class BusinessCommon
             objAccount = New Solroza.Banking.CBS.CBSData.dAccounts
             Return objAccount.GetCustomerNumber(dAcnoID)
         Catch ex As Exception
-            Throw VSTLError(ex, "gCustomerID", "BusinessCommon")
+            Throw LANVOVEXError(ex, "gCustomerID", "BusinessCommon")
         Finally
             objAccount = Nothing
         End Try
@@ -245,7 +245,7 @@ Partial Public Class BusinessCommon
             Dim retDate As Date = objBranchMaster.GetWorkingDate(BranchID)
             Return retDate
         Catch ex As Exception
-            Throw VSTLError(ex, "FetchWorkingDate", "BusinessCommon")
+            Throw LANVOVEXError(ex, "FetchWorkingDate", "BusinessCommon")
         Finally
             objBranchMaster = Nothing
         End Try
@@ -264,7 +264,7 @@ Partial Public Class BusinessCommon
             End If
             objBankParameters = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "gWorkingDateofHO", "BusinessCommon")
+            Throw LANVOVEXError(ex, "gWorkingDateofHO", "BusinessCommon")
         End Try
     End Function
 
@@ -276,7 +276,7 @@ Partial Public Class BusinessCommon
             objSchameNature.GetSchemeNature(pAccountType, retVal)
             GetSchemeNature = retVal
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSchemeNature", "BusinessCommon")
+            Throw LANVOVEXError(ex, "GetSchemeNature", "BusinessCommon")
         End Try
     End Function
 
@@ -317,7 +317,7 @@ Partial Public Class BusinessCommon
             End With
             objTransactionType = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "gTrnTypeDesc", "BusinessCommon")
+            Throw LANVOVEXError(ex, "gTrnTypeDesc", "BusinessCommon")
         End Try
     End Function
 
@@ -328,7 +328,7 @@ Partial Public Class BusinessCommon
             gBranchBaseCurrency = dbranchmaster.GetBranchBaseCurrency(pBranchCode)
             dbranchmaster = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "gBranchBaseCurrency", "BusinessCommon")
+            Throw LANVOVEXError(ex, "gBranchBaseCurrency", "BusinessCommon")
         End Try
     End Function
 
@@ -338,7 +338,7 @@ Partial Public Class BusinessCommon
             gAcCurrency = dAcount.GetAcCurrency(pAcNo)
             dAcount = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "gAcCurrency", "BusinessCommon")
+            Throw LANVOVEXError(ex, "gAcCurrency", "BusinessCommon")
         End Try
     End Function
 
@@ -349,7 +349,7 @@ Partial Public Class BusinessCommon
             gTerminalCurrency = dTerminals.GetTerminalCurrencyCode(pTerminalId)
             dTerminals = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "gTerminalCurrency", "BusinessCommon")
+            Throw LANVOVEXError(ex, "gTerminalCurrency", "BusinessCommon")
         End Try
     End Function
 
@@ -366,7 +366,7 @@ Partial Public Class BusinessCommon
             End With
             oBranch = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "gBranchName", "BusinessCommon")
+            Throw LANVOVEXError(ex, "gBranchName", "BusinessCommon")
         End Try
     End Function
 
@@ -382,7 +382,7 @@ Partial Public Class BusinessCommon
             If objStatistics.GetRecord(gStatTp, intCode, Nothing, "") Then strRetVal = objStatistics.Descr
             Return strRetVal
         Catch ex As Exception
-            Throw VSTLError(ex, "gStatisticsDescr", "BusinessCommon")
+            Throw LANVOVEXError(ex, "gStatisticsDescr", "BusinessCommon")
         Finally
             objStatistics = Nothing
         End Try
@@ -406,7 +406,7 @@ Partial Public Class BusinessCommon
             End If
             Return retVal
         Catch ex As Exception
-            Throw VSTLError(ex, "GetChargesAmount", "BusinessCommon")
+            Throw LANVOVEXError(ex, "GetChargesAmount", "BusinessCommon")
         Finally
             bizCharges = Nothing
             objCmn = Nothing
@@ -505,7 +505,7 @@ Partial Public Class BusinessCommon
             End If
             Return retVal
         Catch ex As Exception
-            Throw VSTLError(ex, "getBranchCityId", "BusinessCommon")
+            Throw LANVOVEXError(ex, "getBranchCityId", "BusinessCommon")
         Finally
             bizBranchMaster = Nothing
             dtBranch = Nothing
@@ -586,7 +586,7 @@ Partial Public Class BusinessCommon
             ' "12345.67" with Ln 6 comes out as "345.67".
             Return Right(Space(Ln) & AmtStr, Ln)
         Catch ex As Exception
-            Throw VSTLError(ex, "AmtFmt", "BusinessCommon")
+            Throw LANVOVEXError(ex, "AmtFmt", "BusinessCommon")
         End Try
     End Function
 
@@ -618,7 +618,7 @@ Partial Public Class BusinessCommon
             ' Padded and cut to Ln characters on the left, the same as AmtFmt.
             Return Right(Space(Ln) & AmtStr, Ln)
         Catch ex As Exception
-            Throw VSTLError(ex, "AmtFmtC", "BusinessCommon")
+            Throw LANVOVEXError(ex, "AmtFmtC", "BusinessCommon")
         End Try
     End Function
 #End Region

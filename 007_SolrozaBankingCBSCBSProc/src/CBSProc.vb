@@ -19,7 +19,7 @@ End Class
 'This File Keeps the Record of ECS Account Transactions 
 '**************************************************************************************************************************
 Public Class bECSClientMaster
-    Inherits Solroza.Banking.CBS.Interfaces.BusinessCommon
+    Inherits Solroza.Banking.CBS.CBSProc.BusinessCommon
     Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bECSClientMaster"
 
     Private mvarAuto As Int32
@@ -262,9 +262,9 @@ Public Class bECSClientMaster
 
             End With
         Catch ex As Exception
-            ' Each method rethrows through VSTLError with its own name and the module name, so
+            ' Each method rethrows through LANVOVEXError with its own name and the module name, so
             ' the error report shows where it happened.
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -297,7 +297,7 @@ Public Class bECSClientMaster
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -314,7 +314,7 @@ Public Class bECSClientMaster
             odECSClientMaster = New dECSClientMaster
             GetList = odECSClientMaster.GetList(mBranchcode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             odECSClientMaster = Nothing
 
@@ -340,7 +340,7 @@ Public Class bECSClientMaster
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
 
         End Try
 
@@ -376,12 +376,12 @@ Public Class bECSClientMaster
             odECSClientMaster = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
     ''' Hands out the next record number from the data layer. The data object is created before
-    ''' the Try, so a failure while creating it is not wrapped by VSTLError.
+    ''' the Try, so a failure while creating it is not wrapped by LANVOVEXError.
     ''' </summary>
     Public Function AutoNo() As Integer
 
@@ -391,7 +391,7 @@ Public Class bECSClientMaster
         Try
             AutoNo = odECSClientMaster.GetAutoNo()
         Catch ex As Exception
-            Throw VSTLError(ex, "AutoNo", gModuleName)
+            Throw LANVOVEXError(ex, "AutoNo", gModuleName)
         Finally
             odECSClientMaster = Nothing
         End Try

@@ -230,7 +230,7 @@ Public Class ClsImpDailyAscii : Inherits BusinessCommon
         Catch ex As Exception
             ' Any failure is wrapped with the method and module name and rethrown, so callers get
             ' an exception, not False.
-            Throw VSTLError(ex, "ProcessFile", gModuleName)
+            Throw LANVOVEXError(ex, "ProcessFile", gModuleName)
         End Try
     End Function
 
@@ -255,7 +255,7 @@ Public Class ClsImpDailyAscii : Inherits BusinessCommon
                 .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateImportLog", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateImportLog", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -266,7 +266,7 @@ Public Class ClsImpDailyAscii : Inherits BusinessCommon
             Dim objGLAc As New bAccountType
             Return objGLAc.GetAcTypeForDailyDeposit
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDailyDepositAcType", gModuleName)
+            Throw LANVOVEXError(ex, "GetDailyDepositAcType", gModuleName)
         End Try
     End Function
 End Class

@@ -204,7 +204,7 @@ Public Class bCourierInward : Inherits BusinessCommon
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, NameOf(FillProperties), gModuleName)
+            Throw LANVOVEXError(ex, NameOf(FillProperties), gModuleName)
         End Try
     End Sub
 
@@ -232,7 +232,7 @@ Public Class bCourierInward : Inherits BusinessCommon
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, NameOf(FillRs), gModuleName)
+            Throw LANVOVEXError(ex, NameOf(FillRs), gModuleName)
         End Try
     End Sub
 #End Region
@@ -250,7 +250,7 @@ Public Class bCourierInward : Inherits BusinessCommon
             Return rsMain
 
         Catch ex As Exception
-            Throw VSTLError(ex, NameOf(GetList), gModuleName)
+            Throw LANVOVEXError(ex, NameOf(GetList), gModuleName)
 
 
         Finally
@@ -283,7 +283,7 @@ Public Class bCourierInward : Inherits BusinessCommon
             objData = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, NameOf(GetRecord), gModuleName)
+            Throw LANVOVEXError(ex, NameOf(GetRecord), gModuleName)
 
         End Try
 
@@ -324,7 +324,7 @@ Public Class bCourierInward : Inherits BusinessCommon
             objData = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, NameOf(InsertUpdateRecord), gModuleName)
+            Throw LANVOVEXError(ex, NameOf(InsertUpdateRecord), gModuleName)
         End Try
     End Function
 
@@ -339,7 +339,7 @@ Public Class bCourierInward : Inherits BusinessCommon
         Try
             AutoNo = objData.GetAutoNo()
         Catch ex As Exception
-            Throw VSTLError(ex, NameOf(AutoNo), gModuleName)
+            Throw LANVOVEXError(ex, NameOf(AutoNo), gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -353,7 +353,7 @@ End Class
 
 ''' <summary>
 ''' Holds one courier company record. Not-found and validation messages go into ErrorStr; other
-''' failures are rethrown through VSTLError.
+''' failures are rethrown through LANVOVEXError.
 ''' </summary>
 Public Class bCourierMaster : Inherits BusinessCommon
 
@@ -458,7 +458,7 @@ Public Class bCourierMaster : Inherits BusinessCommon
             If IsNothing(rsMain) OrElse rsMain.Rows.Count = 0 Then Exit Sub
             Call FillProperties(rsMain.Rows(0))
         Catch ex As Exception
-            Throw VSTLError(ex, NameOf(FillProperties), gModuleName)
+            Throw LANVOVEXError(ex, NameOf(FillProperties), gModuleName)
         End Try
     End Sub
 
@@ -466,7 +466,7 @@ Public Class bCourierMaster : Inherits BusinessCommon
         Try
             If IsNothing(dr) Then Exit Sub
             ' Code is the one column read without a null check, so a DBNull here fails the
-            ' conversion and is rethrown through VSTLError.
+            ' conversion and is rethrown through LANVOVEXError.
             Code = dr("Code")
             ' DBNull.ToString gives an empty string, so a null name or address reads as "".
             CompanyName = dr("CompanyName").ToString.Trim
@@ -497,7 +497,7 @@ Public Class bCourierMaster : Inherits BusinessCommon
                 CorrNode = dr("CorrNode")
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, NameOf(FillProperties), gModuleName)
+            Throw LANVOVEXError(ex, NameOf(FillProperties), gModuleName)
         End Try
     End Sub
 
@@ -507,7 +507,7 @@ Public Class bCourierMaster : Inherits BusinessCommon
             If IsNothing(rsMain) OrElse rsMain.Rows.Count = 0 Then Exit Sub
             Call FillRs(rsMain.Rows(0))
         Catch ex As Exception
-            Throw VSTLError(ex, NameOf(FillRs), gModuleName)
+            Throw LANVOVEXError(ex, NameOf(FillRs), gModuleName)
         End Try
     End Sub
 
@@ -551,7 +551,7 @@ Public Class bCourierMaster : Inherits BusinessCommon
                 dr("CorrNode") = CorrNode
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, NameOf(FillRs), gModuleName)
+            Throw LANVOVEXError(ex, NameOf(FillRs), gModuleName)
         End Try
     End Sub
 #End Region
@@ -569,7 +569,7 @@ Public Class bCourierMaster : Inherits BusinessCommon
             If IsNothing(CompanyName) OrElse CompanyName.Trim.Length = 0 Then ErrorStr = GetBusinessMessage(BusinessResource.TransResource, "Trn0599")
             If ErrorStr.Trim.Length = 0 Then IsValid = True
         Catch ex As Exception
-            Throw VSTLError(ex, NameOf(IsValid), gModuleName)
+            Throw LANVOVEXError(ex, NameOf(IsValid), gModuleName)
         End Try
     End Function
 #End Region
@@ -588,7 +588,7 @@ Public Class bCourierMaster : Inherits BusinessCommon
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, NameOf(GetRecord), gModuleName)
+            Throw LANVOVEXError(ex, NameOf(GetRecord), gModuleName)
         End Try
     End Function
 #End Region
@@ -614,7 +614,7 @@ Public Class bCourierMaster : Inherits BusinessCommon
             ' caller's values.
             If InsertUpdateRecord = True Then FillProperties()
         Catch ex As Exception
-            Throw VSTLError(ex, NameOf(InsertUpdateRecord), gModuleName)
+            Throw LANVOVEXError(ex, NameOf(InsertUpdateRecord), gModuleName)
         End Try
     End Function
 #End Region
@@ -625,7 +625,7 @@ Public Class bCourierMaster : Inherits BusinessCommon
         Try
             GetList = objData.GetList()
         Catch ex As Exception
-            Throw VSTLError(ex, NameOf(GetList), gModuleName)
+            Throw LANVOVEXError(ex, NameOf(GetList), gModuleName)
         End Try
     End Function
 #End Region

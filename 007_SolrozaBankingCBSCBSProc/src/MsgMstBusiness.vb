@@ -115,7 +115,7 @@ Public Class MsgMstBusiness
                 GetLastMessage = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLastMessage", gModuleName)
+            Throw LANVOVEXError(ex, "GetLastMessage", gModuleName)
         End Try
     End Function
 
@@ -129,7 +129,7 @@ Public Class MsgMstBusiness
                 GetAllMessages = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAllMessages", gModuleName)
+            Throw LANVOVEXError(ex, "GetAllMessages", gModuleName)
         End Try
     End Function
 

@@ -204,7 +204,7 @@ Public Class bAdvanceCheques
 			obj = Nothing
 			Exit Function
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetRecord", gModuleName)
+			Throw LANVOVEXError(ex, "GetRecord", gModuleName)
 		End Try
 	End Function
 
@@ -213,13 +213,13 @@ Public Class bAdvanceCheques
 		Try
                Return (New CBSData.dAdvancesCheques).GetListByTrnType(Acno, TrnType)
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetListByTrnType", gModuleName)
+			Throw LANVOVEXError(ex, "GetListByTrnType", gModuleName)
 		End Try
 	End Function
 
 	''' <summary>
 	''' In update mode FillRs writes into row 0 of rsMain, so a successful GetRecord must come
-	''' first. Otherwise the row access throws and the exception is rethrown through VSTLError.
+	''' first. Otherwise the row access throws and the exception is rethrown through LANVOVEXError.
 	''' </summary>
 	Public Function InsertUpdateRecord(ByRef UpdateMode As DataUpdateEnum) As Boolean
 		Try
@@ -250,7 +250,7 @@ Public Class bAdvanceCheques
 			Exit Function
 		Catch ex As Exception
 
-			Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+			Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 		End Try
 	End Function
 
@@ -405,7 +405,7 @@ Public Class bAdvanceCheques
 			If IsValid Then ErrorStr = accNme
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "IsValid", gModuleName)
+			Throw LANVOVEXError(ex, "IsValid", gModuleName)
 		End Try
 
 	End Function

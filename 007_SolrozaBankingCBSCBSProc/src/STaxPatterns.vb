@@ -236,7 +236,7 @@ Public Class STaxPatterns
                Maximum = IIf(IsDBNull(dr("Maximum")), 0, dr("Maximum"))
                Exemption = IIf(IsDBNull(dr("Exemption")), 0, dr("Exemption"))
            Catch ex As Exception
-               Throw VSTLError(ex, "FillProperties", gModuleName)
+               Throw LANVOVEXError(ex, "FillProperties", gModuleName)
            End Try
        End Sub
 
@@ -264,7 +264,7 @@ Public Class STaxPatterns
                dr("Maximum") = Maximum
                dr("Exemption") = Exemption
            Catch ex As Exception
-               Throw VSTLError(ex, "FillRs", gModuleName)
+               Throw LANVOVEXError(ex, "FillRs", gModuleName)
            End Try
        End Sub
 
@@ -279,7 +279,7 @@ Public Class STaxPatterns
                If rsMain.Rows.Count > 0 Then FillProperties()
                Return True
            Catch ex As Exception
-               Throw VSTLError(ex, "GetRecord", gModuleName)
+               Throw LANVOVEXError(ex, "GetRecord", gModuleName)
            End Try
        End Function
 
@@ -410,7 +410,7 @@ Public Class STaxPatterns
                Return True
 
            Catch ex As Exception
-               Throw VSTLError(ex, "InsertUpdateByPatternListString", gModuleName)
+               Throw LANVOVEXError(ex, "InsertUpdateByPatternListString", gModuleName)
            End Try
 
        End Function
@@ -448,7 +448,7 @@ Public Class STaxPatterns
                objData = Nothing
                Return rtn
            Catch ex As Exception
-               Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+               Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
            End Try
        End Function
 
@@ -459,7 +459,7 @@ Public Class STaxPatterns
                dt = objL.GetListByTaxCode_PatternCode(pTaxCode, pPatternCode)
                Return dt
            Catch ex As Exception
-               Throw VSTLError(ex, "MISC. FUNCTION", gModuleName)
+               Throw LANVOVEXError(ex, "MISC. FUNCTION", gModuleName)
            End Try
        End Function
        Public Function GetEmptyListByTaxCode_PatternCode() As DataTable
@@ -469,7 +469,7 @@ Public Class STaxPatterns
                dt = objL.GetEmptyListByTaxCode_PatternCode()
                Return dt
            Catch ex As Exception
-               Throw VSTLError(ex, "GetEmptyListByTaxCode_PatternCode", gModuleName)
+               Throw LANVOVEXError(ex, "GetEmptyListByTaxCode_PatternCode", gModuleName)
            End Try
        End Function
        Public Function GetDistinctPatternList(ByVal pTaxCode As Short) As DataTable
@@ -477,7 +477,7 @@ Public Class STaxPatterns
                Dim objData As New CBSData.dSTaxPatterns
                Return objData.GetDistinctPatternList(pTaxCode)
            Catch ex As Exception
-               Throw VSTLError(ex, "GetDistinctPatternList", gModuleName)
+               Throw LANVOVEXError(ex, "GetDistinctPatternList", gModuleName)
            End Try
        End Function
        Public Function GetList() As DataTable
@@ -485,7 +485,7 @@ Public Class STaxPatterns
                Dim objData As New CBSData.dSTaxPatterns
                Return objData.GetList()
            Catch ex As Exception
-               Throw VSTLError(ex, "GetList", gModuleName)
+               Throw LANVOVEXError(ex, "GetList", gModuleName)
            End Try
        End Function
        ''' <summary>
@@ -600,7 +600,7 @@ Public Class STaxPatterns
                    Changes.AddChanges(BRANCHCODE, lCorrectionId, "STaxPatterns", "Exemption", dr("Exemption") & "", "Old Exemption : " & dr("Exemption") & "", rwOld("Exemption") & "", "New Exemption : " & rwOld("Exemption") & "", dr("Auto"), 0, dTransDate, CorrectedOpr, CorrectedOpr, CorrectionStateEnum.Edited, CorrectedNode, System.DBNull.Value, iTranSource, 0, Val(deviceCode), CorrectedNode)
                End If
            Catch ex As Exception
-               Throw VSTLError(ex, "RecordChanges", gModuleName)
+               Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
            End Try
        End Sub
 
@@ -611,7 +611,7 @@ Public Class STaxPatterns
                ' fails.
                Return ObjBRunningNumbers.NextNumber(RunningNumbersEnum.CorrectionBatchId)
            Catch ex As Exception
-               Throw VSTLError(ex, "GetCorrectionBatchId", gModuleName)
+               Throw LANVOVEXError(ex, "GetCorrectionBatchId", gModuleName)
            End Try
        End Function
 

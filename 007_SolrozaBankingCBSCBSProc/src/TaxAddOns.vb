@@ -60,7 +60,7 @@ Public Class TaxAddOns
         End Set
     End Property
     ''' <summary>
-    ''' Needs at least one row in rsMain, or it throws through VSTLError. Null codes, rate and
+    ''' Needs at least one row in rsMain, or it throws through LANVOVEXError. Null codes, rate and
     ''' exemption are read as 0.
     ''' </summary>
     Private Sub FillProperties()
@@ -72,7 +72,7 @@ Public Class TaxAddOns
             Rate_Renamed = CDec(IIf(IsDBNull(dr("Rate")), 0, dr("Rate")))
             Exemption = CDec(IIf(IsDBNull(dr("Exemption")), 0, dr("Exemption")))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
 
     End Sub
@@ -92,7 +92,7 @@ Public Class TaxAddOns
             dr("Exemption") = (Exemption)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
 
     End Sub
@@ -111,7 +111,7 @@ Public Class TaxAddOns
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef UpdateMode As EnumClass.DataUpdateEnum) As Boolean
@@ -136,7 +136,7 @@ Public Class TaxAddOns
             NewdSTaxAddOns = Nothing
             InsertUpdateRecord = r
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             NewdSTaxAddOns = Nothing
         End Try
@@ -158,7 +158,7 @@ Public Class TaxAddOns
                 GetListByTax_PatternCode = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByTax_PatternCode", gModuleName)
+            Throw LANVOVEXError(ex, "GetListByTax_PatternCode", gModuleName)
         Finally
             dtList = Nothing
         End Try

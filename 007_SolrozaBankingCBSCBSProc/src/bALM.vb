@@ -5,14 +5,14 @@ Imports System.Data.SqlClient
 ''' <summary>
 ''' Business wrapper over dALM for asset-liability maturity reports and their definitions. Each
 ''' method creates its own dALM, so no data-layer state carries from one call to the next. Messages
-''' from the data layer surface through strErr, and exceptions are rethrown through VSTLError with
+''' from the data layer surface through strErr, and exceptions are rethrown through LANVOVEXError with
 ''' the method name and gModuleName.
 ''' </summary>
 Public Class bALM
     Inherits Solroza.Banking.CBS.CBSProc.BusinessCommon
 
     ''' <summary>
-    ''' Passed to VSTLError so that wrapped exceptions name this class.
+    ''' Passed to LANVOVEXError so that wrapped exceptions name this class.
     ''' </summary>
     Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bALM" 'Module Name
 
@@ -80,7 +80,7 @@ Public Class bALM
             End If
             objData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetALMAcTypeWise", gModuleName)
+            Throw LANVOVEXError(ex, "GetALMAcTypeWise", gModuleName)
         End Try
     End Function
 
@@ -99,7 +99,7 @@ Public Class bALM
                 strError = objData.strErr
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetALMFDPreiodAmt", gModuleName)
+            Throw LANVOVEXError(ex, "GetALMFDPreiodAmt", gModuleName)
         End Try
     End Function
 
@@ -129,7 +129,7 @@ Public Class bALM
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetALMFDRatePreiod", gModuleName)
+            Throw LANVOVEXError(ex, "GetALMFDRatePreiod", gModuleName)
         End Try
     End Function
 
@@ -159,7 +159,7 @@ Public Class bALM
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetALMFDRateAmount", gModuleName)
+            Throw LANVOVEXError(ex, "GetALMFDRateAmount", gModuleName)
         End Try
     End Function
 
@@ -204,7 +204,7 @@ Public Class bALM
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDepositQuery", gModuleName)
+            Throw LANVOVEXError(ex, "GetDepositQuery", gModuleName)
         End Try
     End Function
 
@@ -236,7 +236,7 @@ Public Class bALM
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetALMLoanReport", gModuleName)
+            Throw LANVOVEXError(ex, "GetALMLoanReport", gModuleName)
         End Try
     End Function
 
@@ -266,7 +266,7 @@ Public Class bALM
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBillsALM", gModuleName)
+            Throw LANVOVEXError(ex, "GetBillsALM", gModuleName)
         End Try
     End Function
 
@@ -276,7 +276,7 @@ Public Class bALM
             Dim objdata As New Solroza.Banking.CBS.CBSData.dALM
             GetALMRepMasterList = objdata.GetALMRepMasterList()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetALMRepMasterList", gModuleName)
+            Throw LANVOVEXError(ex, "GetALMRepMasterList", gModuleName)
         End Try
     End Function
 
@@ -300,7 +300,7 @@ Public Class bALM
             objData.ALMRepTitle = strALMRepTitle
             GetDataUpdateALMRepMast = objData.GetDataUpdateALMRepMast(intDataUpdate)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDataUpdateALMRepMast", gModuleName)
+            Throw LANVOVEXError(ex, "GetDataUpdateALMRepMast", gModuleName)
         End Try
     End Function
 
@@ -325,7 +325,7 @@ Public Class bALM
             End If
             GetDeleteALMRepMaster = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDeleteALMRepMaster", gModuleName)
+            Throw LANVOVEXError(ex, "GetDeleteALMRepMaster", gModuleName)
         End Try
     End Function
 
@@ -340,7 +340,7 @@ Public Class bALM
             Dim objdata As New Solroza.Banking.CBS.CBSData.dALM
             GetALMMapingList = objdata.GetALMMapingList(intRepNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetALMMapingList", gModuleName)
+            Throw LANVOVEXError(ex, "GetALMMapingList", gModuleName)
         End Try
     End Function
 
@@ -388,7 +388,7 @@ Public Class bALM
             End If
             GetALMMapingInsertUpdate = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetALMMapingInsertUpdate", gModuleName)
+            Throw LANVOVEXError(ex, "GetALMMapingInsertUpdate", gModuleName)
         End Try
     End Function
 
@@ -404,7 +404,7 @@ Public Class bALM
             End If
             GetALMMapingInsertUpdate1 = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetALMMapingInsertUpdate", gModuleName)
+            Throw LANVOVEXError(ex, "GetALMMapingInsertUpdate", gModuleName)
         End Try
     End Function
 
@@ -421,7 +421,7 @@ Public Class bALM
             End If
             GetALMMapingDelete = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetALMMapingDelete", gModuleName)
+            Throw LANVOVEXError(ex, "GetALMMapingDelete", gModuleName)
         End Try
     End Function
 
@@ -430,7 +430,7 @@ Public Class bALM
             Dim objdata As New Solroza.Banking.CBS.CBSData.dALM
             GetALMNoteList = objdata.GetALMNoteList(intRepNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetALMNoteList", gModuleName)
+            Throw LANVOVEXError(ex, "GetALMNoteList", gModuleName)
         End Try
     End Function
 
@@ -453,7 +453,7 @@ Public Class bALM
             End If
             GetALMReportInsert = blnexists
         Catch ex As Exception
-            Throw VSTLError(ex, "GetALMReportInsert", gModuleName)
+            Throw LANVOVEXError(ex, "GetALMReportInsert", gModuleName)
         End Try
     End Function
 
@@ -472,7 +472,7 @@ Public Class bALM
             End If
             GetALMNoteInsert = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetALMNoteInsert", gModuleName)
+            Throw LANVOVEXError(ex, "GetALMNoteInsert", gModuleName)
         End Try
     End Function
 
@@ -485,7 +485,7 @@ Public Class bALM
             If objdata.GetALMReportDelete(ALMRepNo) = False Then Exit Function
             GetALMReportDelete = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetALMReportDelete", gModuleName)
+            Throw LANVOVEXError(ex, "GetALMReportDelete", gModuleName)
         End Try
 
     End Function
@@ -501,7 +501,7 @@ Public Class bALM
             Dim objdata As New Solroza.Banking.CBS.CBSData.dALM
             GetALMReport = objdata.GetALMReport(blndata, RepDate, ALMRepNo, intResMatDate, note1, note2, note3, note4, note5, note6, pblBankName, pblBranchName, pblCityName, workingdate, userid, terminalid)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetALMReport", gModuleName)
+            Throw LANVOVEXError(ex, "GetALMReport", gModuleName)
         End Try
     End Function
 
@@ -524,7 +524,7 @@ Public Class bALM
             End If
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetALMRepMasterRec", gModuleName)
+            Throw LANVOVEXError(ex, "GetALMRepMasterRec", gModuleName)
         End Try
     End Function
 

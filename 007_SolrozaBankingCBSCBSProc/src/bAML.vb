@@ -43,7 +43,7 @@ Public Class bAML
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCustomerAcTransInfo", gModuleName)
+            Throw LANVOVEXError(ex, "GetCustomerAcTransInfo", gModuleName)
         Finally
             ' Finally drops the reference on both the success path and the exception path.
             objData = Nothing

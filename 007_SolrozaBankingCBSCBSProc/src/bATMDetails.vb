@@ -112,7 +112,7 @@ Public Class bATMDetails
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -137,7 +137,7 @@ Public Class bATMDetails
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -149,7 +149,7 @@ Public Class bATMDetails
             rsTemp = objData.GetList()
             Return rsTemp
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             ' Clearing the local after Return does not affect the table already handed to the
             ' caller.
@@ -173,7 +173,7 @@ Public Class bATMDetails
             End If
             objData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -224,7 +224,7 @@ Public Class bATMDetails
             End If
             objData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -236,7 +236,7 @@ Public Class bATMDetails
             rsTemp = objData.GETCurrencycode
             Return rsTemp
         Catch ex As Exception
-            Throw VSTLError(ex, "GETCurrencycode", gModuleName)
+            Throw LANVOVEXError(ex, "GETCurrencycode", gModuleName)
         Finally
             rsTemp = Nothing
             objData = Nothing
@@ -251,7 +251,7 @@ Public Class bATMDetails
             rsTemp = objData.GetBranchCode
             Return rsTemp
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBranchCode", gModuleName)
+            Throw LANVOVEXError(ex, "GetBranchCode", gModuleName)
         Finally
             rsTemp = Nothing
             objData = Nothing
@@ -265,7 +265,7 @@ Public Class bATMDetails
             rsTemp = objData.GetUser(Currencycode, Branchcode)
             Return rsTemp
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUser", gModuleName)
+            Throw LANVOVEXError(ex, "GetUser", gModuleName)
         Finally
             rsTemp = Nothing
             objData = Nothing
@@ -281,7 +281,7 @@ Public Class bATMDetails
             rsTemp = objData.GetUserName(Currencycode, Branchcode, alphacode)
             Return rsTemp
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUser", gModuleName)
+            Throw LANVOVEXError(ex, "GetUser", gModuleName)
         Finally
             rsTemp = Nothing
             objData = Nothing
@@ -347,7 +347,7 @@ Public Class bATMDetails
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
     End Sub
 End Class

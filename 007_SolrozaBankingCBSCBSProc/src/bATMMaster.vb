@@ -132,7 +132,7 @@ Public Class bATMMaster
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -156,7 +156,7 @@ Public Class bATMMaster
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -176,7 +176,7 @@ Public Class bATMMaster
             clsDs = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
 
     End Function
@@ -211,7 +211,7 @@ Public Class bATMMaster
             Return InsertUpdateRecord
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
 
     End Function
@@ -225,7 +225,7 @@ Public Class bATMMaster
             clsDS = New dATMMaster
             GetListByCityCode = clsDS.GetListByCityCode(intCitycode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByCityCode", gModuleName)
+            Throw LANVOVEXError(ex, "GetListByCityCode", gModuleName)
         Finally
             clsDS = Nothing
         End Try

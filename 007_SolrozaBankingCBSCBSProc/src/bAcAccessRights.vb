@@ -87,7 +87,7 @@ Public Class bAcAccessRights
                     EntryOpr = IIf(IsDBNull(.Item("EntryOpr")) = True, 0, .Item("EntryOpr"))
                     EntryDate = IIf(IsDBNull(.Item("EntryDate")) = True, Nothing, .Item("EntryDate"))
                 Catch ex As Exception
-                    Throw VSTLError(ex, "FillProperties", gModuleName)
+                    Throw LANVOVEXError(ex, "FillProperties", gModuleName)
                 End Try
             End With
         End If
@@ -120,7 +120,7 @@ Public Class bAcAccessRights
                         myCurrentRow.Item("EntryOpr") = EntryOpr
                     End If
                 Catch ex As Exception
-                    Throw VSTLError(ex, "FillRs", gModuleName)
+                    Throw LANVOVEXError(ex, "FillRs", gModuleName)
                 End Try
             End With
         End If
@@ -130,7 +130,7 @@ Public Class bAcAccessRights
         Try
             GetList = objData.GetList()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -147,7 +147,7 @@ Public Class bAcAccessRights
             FillProperties()
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -168,7 +168,7 @@ Public Class bAcAccessRights
                 FillProperties()
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 End Class

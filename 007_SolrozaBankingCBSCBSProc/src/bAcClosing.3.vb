@@ -1914,7 +1914,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
         Catch ex As Exception
             ' Wraps the exception with the method and module names and rethrows it, so no Boolean
             ' is returned on an error.
-            Throw VSTLError(ex, "PassReject", gModuleName)
+            Throw LANVOVEXError(ex, "PassReject", gModuleName)
 
         Finally
             ' Releases the cashier table loaded at 1516 whether the method completed, failed

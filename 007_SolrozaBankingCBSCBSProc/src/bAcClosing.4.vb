@@ -55,7 +55,7 @@ Partial Public Class bAcClosing
             End Select
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidChequeNumber", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidChequeNumber", gModuleName)
         End Try
 
     End Function
@@ -120,7 +120,7 @@ Partial Public Class bAcClosing
 
             GetFolioChargesOnAcClose = mvarfoliocharge
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFolioChargesOnAcClose", gModuleName)
+            Throw LANVOVEXError(ex, "GetFolioChargesOnAcClose", gModuleName)
         End Try
 
     End Function
@@ -129,7 +129,7 @@ Partial Public Class bAcClosing
         Try
 
             ' Only the first row is read, so rsMain must hold at least one row. An empty table
-            ' raises an error that is rethrown through VSTLError.
+            ' raises an error that is rethrown through LANVOVEXError.
             With rsMain
 
                 ClosingDate = GetDateFromDB(.Rows(0)("ClosingDate"))
@@ -177,7 +177,7 @@ Partial Public Class bAcClosing
                 closereason = CInt(IIf(IsDBNull(.Rows(0)("closereason")), 0, .Rows(0)("closereason")))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 End Class

@@ -66,7 +66,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -79,7 +79,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
             FillProperties()
             GetRecord = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -97,7 +97,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
             FillProperties()
             GetRecordByAuto = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByAuto", gModuleName)
         End Try
     End Function
 
@@ -123,7 +123,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
             InsertUpdateRecord = objdb.InsertUpdateRecord(rsMain)
             objdb = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -133,7 +133,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
             ' Closes the limit linked to the current Acno as part of closing the account.
             Return bLAcPtr.MarkLimitAsCloseOnAcClosing(Acno)
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkLimitAsClose", gModuleName)
+            Throw LANVOVEXError(ex, "MarkLimitAsClose", gModuleName)
         End Try
 
     End Function
@@ -148,7 +148,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
             GetLoanEMI_DrIntValues = objDB.GetEMIIntAndDrIntForAcClosing(pAcno, pWorkingDate, poutEMIInt, poutDrInt)
             objDB = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLoanEMI_DrIntValues", gModuleName)
+            Throw LANVOVEXError(ex, "GetLoanEMI_DrIntValues", gModuleName)
         End Try
     End Function
     Public Function AddRecToTDSMaster(dblAcno As Double, pIntAmt As Decimal, pTaxAmt As Decimal, pTaxRate As Single, intRate As Decimal, lngDailyAuto As Long) As Boolean
@@ -206,7 +206,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "AddRecToTDSMaster", "bAcClosing")
+            Throw LANVOVEXError(ex, "AddRecToTDSMaster", "bAcClosing")
         Finally
             bAccount = Nothing
             bTDSMaster = Nothing
@@ -224,7 +224,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
             IsDepositPending = ODB.IsDepositPending(pAcNo)
             ODB = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "IsDepositPending", gModuleName)
+            Throw LANVOVEXError(ex, "IsDepositPending", gModuleName)
         End Try
     End Function
 
@@ -250,7 +250,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "MinimumDate", gModuleName)
+            Throw LANVOVEXError(ex, "MinimumDate", gModuleName)
         End Try
     End Function
 
@@ -261,7 +261,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
 
             Return ODB.IsSIPending(pAcNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "IsSIPending", gModuleName)
+            Throw LANVOVEXError(ex, "IsSIPending", gModuleName)
         Finally
             ODB = Nothing
         End Try
@@ -273,7 +273,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
 
             Return ODB.IsChequebookPending(pAcNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "IsChequebookPending", gModuleName)
+            Throw LANVOVEXError(ex, "IsChequebookPending", gModuleName)
         Finally
             ODB = Nothing
         End Try
@@ -285,7 +285,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
 
             Return ODB.IsLienPending(pAcNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "IsLienPending", gModuleName)
+            Throw LANVOVEXError(ex, "IsLienPending", gModuleName)
         Finally
             ODB = Nothing
         End Try
@@ -313,7 +313,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "insertRecordforMarkAcclose", gModuleName)
+            Throw LANVOVEXError(ex, "insertRecordforMarkAcclose", gModuleName)
         End Try
     End Sub
 

@@ -9,7 +9,7 @@ Partial Public Class bAcClosing
     Inherits BusinessCommon
 
     ''' <summary>
-    ''' Errors rethrown through VSTLError carry this name together with the method name.
+    ''' Errors rethrown through LANVOVEXError carry this name together with the method name.
     ''' </summary>
     Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bAcClosing"
 
@@ -618,9 +618,9 @@ Partial Public Class bAcClosing
 
         Exit Function
 GetChqBookList_Error:
-        ' Any failure, including a missing UnUsedCnt column, is rethrown through VSTLError and
+        ' Any failure, including a missing UnUsedCnt column, is rethrown through LANVOVEXError and
         ' tagged with this method and module.
-        Throw VSTLError(Err.GetException, "GetChqBookList", gModuleName)
+        Throw LANVOVEXError(Err.GetException, "GetChqBookList", gModuleName)
     End Function
 
     Public Function FindAgClgBalance() As Decimal
@@ -638,7 +638,7 @@ GetChqBookList_Error:
 
         Exit Function
 FindAgClgBalance_Error:
-        Throw VSTLError(Err.GetException, "FindAgClgBalance", gModuleName)
+        Throw LANVOVEXError(Err.GetException, "FindAgClgBalance", gModuleName)
     End Function
 
     Public Function FindSIEntriesPending() As Boolean
@@ -653,7 +653,7 @@ FindAgClgBalance_Error:
 
         Exit Function
 FindSIEntriesPending_Error:
-        Throw VSTLError(Err.GetException, "FindSIEntriesPending", gModuleName)
+        Throw LANVOVEXError(Err.GetException, "FindSIEntriesPending", gModuleName)
     End Function
 
     Public Function FindIfChqInBooking() As Boolean
@@ -670,7 +670,7 @@ FindSIEntriesPending_Error:
 
         Exit Function
 FindIfChqInBooking_Error:
-        Throw VSTLError(Err.GetException, "FindIfChqInBooking", gModuleName)
+        Throw LANVOVEXError(Err.GetException, "FindIfChqInBooking", gModuleName)
     End Function
 
     ''' <summary>
@@ -740,7 +740,7 @@ FindIfChqInBooking_Error:
 
 FindInterest_Error:
 
-        Throw VSTLError(Err.GetException(), "FindInterest", gModuleName)
+        Throw LANVOVEXError(Err.GetException(), "FindInterest", gModuleName)
     End Function
 
     Private Function IsLoanPending(ByVal pAcNo As Double) As Boolean
@@ -749,7 +749,7 @@ FindInterest_Error:
 
         Exit Function
 IsLoanPending_Error:
-        Throw VSTLError(Err.GetException, "IsLoanPending", gModuleName)
+        Throw LANVOVEXError(Err.GetException, "IsLoanPending", gModuleName)
     End Function
 
     Public Function FindPendingCharges() As Decimal
@@ -758,7 +758,7 @@ IsLoanPending_Error:
         Exit Function
 
 FindPendingCharges_Error:
-        Throw VSTLError(Err.GetException, "FindPendingCharges", gModuleName)
+        Throw LANVOVEXError(Err.GetException, "FindPendingCharges", gModuleName)
     End Function
 
     Public Function FindShadowBalance(ByVal pForDr As Boolean, ByVal pForCr As Boolean, ByRef pRetShadowDr As Decimal, ByRef pRetShadowCr As Decimal)
@@ -781,7 +781,7 @@ FindPendingCharges_Error:
 
         Exit Function
 FindShadowBalance_Error:
-        Throw VSTLError(Err.GetException, "FindShadowBalance", gModuleName)
+        Throw LANVOVEXError(Err.GetException, "FindShadowBalance", gModuleName)
     End Function
 
     Public Function IsOCCPending(ByVal pAcNo As Double, ByVal pCloseDate As Date, ByRef pPendingNo As String) As Boolean
@@ -799,7 +799,7 @@ FindShadowBalance_Error:
         Exit Function
 
 IsOCCPending_Error:
-        Throw VSTLError(Err.GetException, "IsOCCPending", gModuleName)
+        Throw LANVOVEXError(Err.GetException, "IsOCCPending", gModuleName)
     End Function
     Public Function IsOBCPending(ByVal pAcNo As Double, ByVal pCloseDate As Date, ByRef pPendingNo As String) As Boolean
         On Error GoTo IsOBCPending_Error
@@ -816,7 +816,7 @@ IsOCCPending_Error:
         Exit Function
 
 IsOBCPending_Error:
-        Throw VSTLError(Err.GetException, "IsOBCPending", gModuleName)
+        Throw LANVOVEXError(Err.GetException, "IsOBCPending", gModuleName)
     End Function
 
     ''' <summary>
@@ -854,7 +854,7 @@ IsOBCPending_Error:
 
 FillDetails_Error:
 
-        Throw VSTLError(Err.GetException, "FillDetails", gModuleName)
+        Throw LANVOVEXError(Err.GetException, "FillDetails", gModuleName)
 
     End Function
 
@@ -909,7 +909,7 @@ FillDetails_Error:
         Exit Function
 GetAcClosingCharges_Error:
 
-        Throw VSTLError(Err.GetException, "GetAcClosingCharges", gModuleName)
+        Throw LANVOVEXError(Err.GetException, "GetAcClosingCharges", gModuleName)
     End Function
 
 End Class

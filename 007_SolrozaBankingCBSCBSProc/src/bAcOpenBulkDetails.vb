@@ -176,7 +176,7 @@ Public Class bAcOpenBulkDetails
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
 
     End Function
@@ -208,7 +208,7 @@ Public Class bAcOpenBulkDetails
             lData = Nothing
             Return lReturn
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             lData = Nothing
         End Try
@@ -224,7 +224,7 @@ Public Class bAcOpenBulkDetails
             GetRS = lData.GetRS(pBranchCode, Stdate, EndDate)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRS", gModuleName)
+            Throw LANVOVEXError(ex, "GetRS", gModuleName)
         Finally
             lData = Nothing
         End Try
@@ -241,7 +241,7 @@ Public Class bAcOpenBulkDetails
             GetNextBatchId = lData.GetNextBatchId()
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextBatchId", gModuleName)
+            Throw LANVOVEXError(ex, "GetNextBatchId", gModuleName)
         Finally
             lData = Nothing
         End Try

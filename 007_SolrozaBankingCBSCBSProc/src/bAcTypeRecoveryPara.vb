@@ -162,7 +162,7 @@ Public Class bAcTypeRecoveryPara
             End With
             Exit Sub
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -190,7 +190,7 @@ Public Class bAcTypeRecoveryPara
             End With
             Exit Sub
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 #End Region
@@ -221,7 +221,7 @@ Public Class bAcTypeRecoveryPara
                 GetRecord = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -250,7 +250,7 @@ Public Class bAcTypeRecoveryPara
             FillProperties()
             dataObj = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 End Class

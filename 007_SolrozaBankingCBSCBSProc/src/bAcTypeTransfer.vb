@@ -166,7 +166,7 @@ Public Class bAcTypeTransfer
             TransferType = CShort(IIf(IsDBNull(rsTemp.Rows(0).Item("TransferType")), 0, rsTemp.Rows(0).Item("TransferType")))
             rsTemp = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -195,7 +195,7 @@ Public Class bAcTypeTransfer
             rsTemp.Rows(0).Item("TransferType") = IIf(TransferType = 0, System.DBNull.Value, TransferType)
             rsTemp = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -216,7 +216,7 @@ Public Class bAcTypeTransfer
             End If
             Return False
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -245,7 +245,7 @@ Public Class bAcTypeTransfer
             daTemp = Nothing
             Return lRet
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -581,7 +581,7 @@ Public Class bAcTypeTransfer
             End If
             Return blnSuccess
         Catch ex As Exception
-            Throw VSTLError(ex, "TransferAccount", gModuleName)
+            Throw LANVOVEXError(ex, "TransferAccount", gModuleName)
         End Try
     End Function
 
@@ -594,7 +594,7 @@ Public Class bAcTypeTransfer
         Try
             GetBasetype = txnData.GetBaseType(mAcType, "")
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBasetype", gModuleName)
+            Throw LANVOVEXError(ex, "GetBasetype", gModuleName)
         End Try
     End Function
 
@@ -861,7 +861,7 @@ Public Class bAcTypeTransfer
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UprateOtherTables", gModuleName)
+            Throw LANVOVEXError(ex, "UprateOtherTables", gModuleName)
         End Try
     End Sub
 
@@ -875,7 +875,7 @@ Public Class bAcTypeTransfer
             Data = New dAcTypeTransfer
             Return Data.IsvalidAcForTransfer(mAcNo, pMsg)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBasetype", gModuleName)
+            Throw LANVOVEXError(ex, "GetBasetype", gModuleName)
         Finally
             Data = Nothing
         End Try
@@ -1149,7 +1149,7 @@ Public Class bAcTypeTransfer
             Exit Sub
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateBrCodeTables", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateBrCodeTables", gModuleName)
         End Try
     End Sub
 End Class

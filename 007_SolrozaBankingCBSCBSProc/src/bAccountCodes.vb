@@ -10,7 +10,7 @@ Partial Public Class bAccountCodes
     ''' <summary>
     ''' Holds one account's classification codes and loads and saves them through dAccountcodes. On
     ''' an edit it writes each changed code to the change history, and it also works out the
-    ''' account's risk score and category. Every failure is rethrown through VSTLError with the
+    ''' account's risk score and category. Every failure is rethrown through LANVOVEXError with the
     ''' method and module name.
     ''' </summary>
     Private disposed As Boolean = False
@@ -328,7 +328,7 @@ Partial Public Class bAccountCodes
                 RiskCategory = IIf(IsDBNull(.Rows(0)("RiskCategory")), 0, .Rows(0)("RiskCategory"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, gProcName, g_modName)
+            Throw LANVOVEXError(ex, gProcName, g_modName)
         End Try
     End Sub
 
@@ -376,7 +376,7 @@ Partial Public Class bAccountCodes
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, gProcName, g_modName)
+            Throw LANVOVEXError(ex, gProcName, g_modName)
         End Try
     End Sub
 
@@ -395,7 +395,7 @@ Partial Public Class bAccountCodes
 
             obj = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, gProcName, g_modName)
+            Throw LANVOVEXError(ex, gProcName, g_modName)
         End Try
     End Function
     ''' <summary>
@@ -440,7 +440,7 @@ Partial Public Class bAccountCodes
             InsertUpdateRecord = f
 
         Catch ex As Exception
-            Throw VSTLError(ex, gProcName, g_modName)
+            Throw LANVOVEXError(ex, gProcName, g_modName)
         End Try
     End Function
     Private Sub RecordChanges()
@@ -608,7 +608,7 @@ Partial Public Class bAccountCodes
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, gProcName, g_modName)
+            Throw LANVOVEXError(ex, gProcName, g_modName)
         Finally
             objHist = Nothing
             objRs = Nothing
@@ -643,7 +643,7 @@ Partial Public Class bAccountCodes
                 ReverseCorrectionDetails = obj.InsertUpdateRecord(rsMain)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, gProcName, g_modName)
+            Throw LANVOVEXError(ex, gProcName, g_modName)
         End Try
     End Function
 
@@ -733,7 +733,7 @@ Partial Public Class bAccountCodes
             pbytRiskCategory = bytCustomerRiskType
             FindRiskTypeAndScoreForAccounts = intAccountRiskScore
         Catch ex As Exception
-            Throw VSTLError(ex, "FindRiskTypeAndScoreForAccounts", g_modName)
+            Throw LANVOVEXError(ex, "FindRiskTypeAndScoreForAccounts", g_modName)
         End Try
     End Function
 

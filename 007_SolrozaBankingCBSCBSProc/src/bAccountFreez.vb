@@ -308,7 +308,7 @@ Public Class bAccountFreez
                 mvarUnFreezbranchcode = IIf(IsDBNull(.Rows(0)("UnFreezbranchcode")), 0, .Rows(0)("UnFreezbranchcode"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -349,7 +349,7 @@ Public Class bAccountFreez
                 .Rows(0)("UnFreezbranchcode") = mvarUnFreezbranchcode
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -368,7 +368,7 @@ Public Class bAccountFreez
                 GetRecordByAuto = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByAuto", gModuleName)
         Finally
             rsTmp = Nothing
         End Try
@@ -402,7 +402,7 @@ Public Class bAccountFreez
             Call FillProperties()
             InsertUpdateRecord = chk
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             rsTmp = Nothing
         End Try
@@ -423,7 +423,7 @@ Public Class bAccountFreez
                 GetRecordByAcNo = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAcNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByAcNo", gModuleName)
         Finally
             rsTmp = Nothing
         End Try
@@ -502,7 +502,7 @@ Public Class bAccountFreez
 
             PassRejectFreez = chk: Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "PassRejectFreez", gModuleName)
+            Throw LANVOVEXError(ex, "PassRejectFreez", gModuleName)
         End Try
     End Function
 
@@ -570,7 +570,7 @@ Public Class bAccountFreez
 
             PassRejectUnFreez = chk: Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "PassRejectUnFreez", gModuleName)
+            Throw LANVOVEXError(ex, "PassRejectUnFreez", gModuleName)
         End Try
     End Function
 
@@ -584,7 +584,7 @@ Public Class bAccountFreez
             rsTemp = New Solroza.Banking.CBS.CBSData.dAccountFreez
             GetListForAuthorisation = rsTemp.GetListForAuthorisation(pBranchCode, shFreezUnfreez)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthorisation", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForAuthorisation", gModuleName)
         End Try
     End Function
 
@@ -594,7 +594,7 @@ Public Class bAccountFreez
             rsTemp = New Solroza.Banking.CBS.CBSData.dAccountFreez
             GetListByAcnoForFreezUnMark = rsTemp.GetListByAcnoForFreezUnMark(mAcno)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByAcnoForFreezUnMark", gModuleName)
+            Throw LANVOVEXError(ex, "GetListByAcnoForFreezUnMark", gModuleName)
         End Try
     End Function
 End Class

@@ -12,7 +12,7 @@ Partial Public Class bAccountMaster
     ''' <summary>
     ''' Copies the first row of rsMain into this object's fields, then optionally loads flexi and
     ''' limit details. rsMain must hold at least one row and every column named below; otherwise the
-    ''' lookup throws and the error is rethrown through VSTLError. Any extra rows are ignored.
+    ''' lookup throws and the error is rethrown through LANVOVEXError. Any extra rows are ignored.
     ''' </summary>
     Private Sub FillProperties()
         Try
@@ -193,7 +193,7 @@ Partial Public Class bAccountMaster
                     ' before this call.
                     If strDetails <> "" Then
                         ' Split must give at least ten elements; a shorter string makes a(9) or an
-                        ' earlier index throw, and the error comes back through VSTLError.
+                        ' earlier index throw, and the error comes back through LANVOVEXError.
                         a = Split(strDetails, "^")
                         ' Val reads only the leading number and returns 0 for text that is not a
                         ' number, so "40000.50abc" gives 40000.5 and "" gives 0, with no error
@@ -216,8 +216,8 @@ Partial Public Class bAccountMaster
             End If
         Catch exp As Exception
             ' Any failure in this method, including a short row set or a short limit string, is
-            ' rethrown as a VSTLError tagged with "FillProperties" and gModuleName.
-            Throw VSTLError(exp, "FillProperties", gModuleName)
+            ' rethrown as a LANVOVEXError tagged with "FillProperties" and gModuleName.
+            Throw LANVOVEXError(exp, "FillProperties", gModuleName)
         End Try
     End Sub
 End Class

@@ -202,7 +202,7 @@ Partial Public Class bAccountMaster
         Catch ex As Exception
             ' Any failure, including a missing first row, is rethrown wrapped with this method's
             ' name and the module name.
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 End Class

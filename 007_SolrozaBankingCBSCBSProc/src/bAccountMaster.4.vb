@@ -37,14 +37,14 @@ Partial Public Class bAccountMaster
             End If
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetRecord", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function GetBalanceInterestList(ByRef AccountNo As Double, ByRef AcStatus As Short) As DataTable
         Try
             Return New dAccountMaster().GetBalanceInterestList(AccountNo, AcStatus, "")
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetBalanceInterestList", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetBalanceInterestList", gModuleName)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef UpdateMode As Enums.EnumClass.DataUpdateEnum) As Boolean
@@ -86,7 +86,7 @@ Partial Public Class bAccountMaster
 
             Exit Function
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 

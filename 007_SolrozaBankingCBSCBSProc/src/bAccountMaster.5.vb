@@ -668,7 +668,7 @@ Partial Public Class bAccountMaster
             ' Any failure, including a bad cast while reading the row or a failed lookup, is
             ' rewrapped with this method's name and gModuleName. Nothing here removes entries
             ' already added before the failure.
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
     End Sub
 

@@ -73,7 +73,7 @@ Partial Public Class bAccountMaster
             objclsSysParam = Nothing
             objclsQISTran = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateQISSchedule", gModuleName)
+            Throw LANVOVEXError(ex, "GenerateQISSchedule", gModuleName)
         End Try
     End Function
 
@@ -106,7 +106,7 @@ Partial Public Class bAccountMaster
             vRtnIIIrd = DateAdd(Microsoft.VisualBasic.DateInterval.Day, -1, vRtnIIIrd)
             vRtnIVth = strYrEndDt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetQtrlyDates", gModuleName)
+            Throw LANVOVEXError(ex, "GetQtrlyDates", gModuleName)
         End Try
     End Sub
 
@@ -132,7 +132,7 @@ Partial Public Class bAccountMaster
             ' Always True when no exception occurs, even if no flexi row was found.
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFlexiDetails", gModuleName)
+            Throw LANVOVEXError(ex, "GetFlexiDetails", gModuleName)
         End Try
     End Function
 
@@ -166,7 +166,7 @@ Partial Public Class bAccountMaster
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ReverseCorrectionDetails", gModuleName)
+            Throw LANVOVEXError(ex, "ReverseCorrectionDetails", gModuleName)
         End Try
     End Function
 
@@ -205,7 +205,7 @@ Partial Public Class bAccountMaster
         Try
             Return New dAccountMaster().InsertRecordInLetterAck(iAccountNo, iReceivDate, iRemarks, iReceiveOpr)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFlexiDetails", gModuleName)
+            Throw LANVOVEXError(ex, "GetFlexiDetails", gModuleName)
         End Try
     End Function
 
@@ -217,7 +217,7 @@ Partial Public Class bAccountMaster
         Try
             daM.UpdateAcInterest(dblAcno, decPenalInt, decInd7Int, decDrInt, decRevInt)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateAcInterest", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateAcInterest", gModuleName)
         Finally
             daM = Nothing
         End Try
@@ -228,7 +228,7 @@ Partial Public Class bAccountMaster
         Try
             daM.UpdateDrInterest(dblAcno, decDrInt)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateAcInterest", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateAcInterest", gModuleName)
         Finally
             daM = Nothing
         End Try
@@ -240,7 +240,7 @@ Partial Public Class bAccountMaster
         Try
             Return daM.GetDrInterestEntryData(branchCode, openingDate, currencyCode, fromAcType, toActype)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDrInterestEntryData", gModuleName)
+            Throw LANVOVEXError(ex, "GetDrInterestEntryData", gModuleName)
         Finally
             daM = Nothing
         End Try
@@ -251,7 +251,7 @@ Partial Public Class bAccountMaster
         Try
             Return daM.UpdateDrInterest(updateString)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateDrInterest", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateDrInterest", gModuleName)
         Finally
             daM = Nothing
         End Try
@@ -264,7 +264,7 @@ Partial Public Class bAccountMaster
             dAcMast = New dAccountMaster
             Return dAcMast.GetOnlyClearBalance(pAcNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetClearBalance", gModuleName)
+            Throw LANVOVEXError(ex, "GetClearBalance", gModuleName)
         Finally
             dAcMast = Nothing
         End Try
@@ -275,7 +275,7 @@ Partial Public Class bAccountMaster
             Dim dTran As New dAccountMaster
             Return dTran.GetDepositExcelFileGenerationdata(sDate, eDate, iBranchCode, StrAcType, sAmount, eAmount)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDepositExcelFileGenerationdata", gModuleName)
+            Throw LANVOVEXError(ex, "GetDepositExcelFileGenerationdata", gModuleName)
         End Try
     End Function
 

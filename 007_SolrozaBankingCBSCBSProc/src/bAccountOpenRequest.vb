@@ -454,7 +454,7 @@ Public Class bAccountOpenRequest
         Catch ex As Exception
             ' Failures are not reported as False. They are wrapped with the method and module
             ' name and thrown to the caller.
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -497,7 +497,7 @@ Public Class bAccountOpenRequest
             DataAccessObj = Nothing
             InsertUpdateRecord = ret
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -812,7 +812,7 @@ Public Class bAccountOpenRequest
             ' was.
             IsValid = True
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         End Try
     End Function
 

@@ -8,7 +8,7 @@ Imports Solroza.Banking.CBS.CBSData
 Public Class bAccountOpening
     Inherits BusinessCommon
     ''' <summary>
-    ''' Passed to VSTLError along with each method name, so a wrapped error shows which method of
+    ''' Passed to LANVOVEXError along with each method name, so a wrapped error shows which method of
     ''' this class raised it.
     ''' </summary>
     Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bAccountOpening"
@@ -988,9 +988,9 @@ Public Class bAccountOpening
                 mvarRegionCode = IIf(IsDBNull(.Item("RegionCode")), 0, .Item("RegionCode"))
             End With
         Catch ex As Exception
-            ' Callers receive whatever VSTLError returns, built from ex and tagged with the method
+            ' Callers receive whatever LANVOVEXError returns, built from ex and tagged with the method
             ' name, rather than ex itself.
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -1107,7 +1107,7 @@ Public Class bAccountOpening
                 .Item("RegionCode") = IIf(mvarRegionCode = 0, DBNull.Value, mvarRegionCode)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRS", gModuleName)
+            Throw LANVOVEXError(ex, "FillRS", gModuleName)
         End Try
     End Sub
 
@@ -1130,7 +1130,7 @@ Public Class bAccountOpening
                 GetRecordByAuto = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByAuto", gModuleName)
         Finally
             ' The data-layer object is created for each call and not kept after it.
             dAccountOpening = Nothing
@@ -1173,7 +1173,7 @@ Public Class bAccountOpening
         Catch ex As Exception
             ' If the save throws, the fields are not reloaded and rsMain keeps the row as FillRS
             ' wrote it.
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             dAccountOpening = Nothing
         End Try
@@ -1197,7 +1197,7 @@ Public Class bAccountOpening
             Dim mData As New dAccountOpening
             GetAcTypeAccountOpeningMapping = mData.GetAcTypeAccountOpeningMapping(pBaseType, pCurrencyCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcTypeAccountOpeningMapping", gModuleName)
+            Throw LANVOVEXError(ex, "GetAcTypeAccountOpeningMapping", gModuleName)
         End Try
     End Function
 End Class

@@ -90,7 +90,7 @@ Public Class bAccountOpeningDocument
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -112,7 +112,7 @@ Public Class bAccountOpeningDocument
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRS", gModuleName)
+            Throw LANVOVEXError(ex, "FillRS", gModuleName)
         End Try
     End Sub
     Public Function GetRecordByAuto(pAutoNo As Integer) As Boolean
@@ -126,7 +126,7 @@ Public Class bAccountOpeningDocument
                 GetRecordByAuto = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByAuto", gModuleName)
         Finally
             dData = Nothing
         End Try
@@ -152,7 +152,7 @@ Public Class bAccountOpeningDocument
             FillProperties()
             InsertUpdateRecord = mResult
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             dData = Nothing
         End Try
@@ -162,7 +162,7 @@ Public Class bAccountOpeningDocument
             Dim dData As New CBSData.dAccountOpeningDocument
             GetListByRefAuto = dData.GetListByRefAuto(pRefAuto)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByRefAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetListByRefAuto", gModuleName)
         End Try
     End Function
     Public Function RemoveDocument(ByVal pAutoNo As Integer) As Boolean
@@ -170,7 +170,7 @@ Public Class bAccountOpeningDocument
             Dim dData As New CBSData.dAccountOpeningDocument
             Call dData.RemoveDocument(Me.mvarAuto)
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveDocument", gModuleName)
+            Throw LANVOVEXError(ex, "RemoveDocument", gModuleName)
         End Try
     End Function
 End Class

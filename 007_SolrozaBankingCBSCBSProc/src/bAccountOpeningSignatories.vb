@@ -7,7 +7,7 @@ Imports Solroza.Banking.CBS.Enums.EnumClass
 Partial Public Class bAccountOpeningSignatories
     Inherits BusinessCommon
     ''' <summary>
-    ''' Module name passed to VSTLError so wrapped exceptions identify this class.
+    ''' Module name passed to LANVOVEXError so wrapped exceptions identify this class.
     ''' </summary>
     Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bAccountOpeningSignatories"
 
@@ -176,7 +176,7 @@ Partial Public Class bAccountOpeningSignatories
                 mvarEmailAddress = IIf(IsDBNull(.Item("EmailAddress")), "", .Item("EmailAddress"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -203,7 +203,7 @@ Partial Public Class bAccountOpeningSignatories
                 .Item("EmailAddress") = IIf(mvarEmailAddress = "", DBNull.Value, mvarEmailAddress)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRS", gModuleName)
+            Throw LANVOVEXError(ex, "FillRS", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -222,7 +222,7 @@ Partial Public Class bAccountOpeningSignatories
                 GetRecordByAuto = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByAuto", gModuleName)
         Finally
             dData = Nothing
         End Try
@@ -252,7 +252,7 @@ Partial Public Class bAccountOpeningSignatories
             FillProperties()
             InsertUpdateRecord = mResult
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             dData = Nothing
         End Try
@@ -266,7 +266,7 @@ Partial Public Class bAccountOpeningSignatories
             Dim dData As New CBSData.dAccountOpeningSignatories
             RemoveListByRefAuto = dData.RemoveListByRefAuto(pRefAuto)
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveListByRefAuto", gModuleName)
+            Throw LANVOVEXError(ex, "RemoveListByRefAuto", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -277,7 +277,7 @@ Partial Public Class bAccountOpeningSignatories
             Dim dData As New CBSData.dAccountOpeningSignatories
             GetListByRefAuto = dData.GetListByRefAuto(pRefAuto)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByRefAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetListByRefAuto", gModuleName)
         End Try
     End Function
 

@@ -131,7 +131,7 @@ Public Class bAccountRecoveryAssign
                 mvarEmployeeName = IIf(IsDBNull(.Rows(0)("EmployeeName")), "", .Rows(0)("EmployeeName"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         Finally
         End Try
     End Sub
@@ -164,7 +164,7 @@ Public Class bAccountRecoveryAssign
                 .Rows(0)("EmployeeName") = mvarEmployeeName
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         Finally
         End Try
     End Sub
@@ -188,7 +188,7 @@ Public Class bAccountRecoveryAssign
                 GetRecordByAuto = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByAuto", gModuleName)
         Finally
             p = Nothing
         End Try
@@ -223,7 +223,7 @@ Public Class bAccountRecoveryAssign
             FillProperties()
             Return result
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             p = Nothing
         End Try
@@ -244,7 +244,7 @@ Public Class bAccountRecoveryAssign
                 GetRecordByAcNo = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAcNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByAcNo", gModuleName)
         Finally
             p = Nothing
         End Try

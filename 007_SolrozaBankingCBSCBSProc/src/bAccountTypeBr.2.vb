@@ -169,8 +169,8 @@ Try
 		Exit Sub
 Catch ex As Exception
 ' Any failure, including a type conversion from the assignments above, is rethrown through
-' VSTLError, tagged with this method's name and gModuleName.
-Throw VSTLError(ex, "FillProperties", gModuleName)
+' LANVOVEXError, tagged with this method's name and gModuleName.
+Throw LANVOVEXError(ex, "FillProperties", gModuleName)
 End Try
 	End Sub
 End Class

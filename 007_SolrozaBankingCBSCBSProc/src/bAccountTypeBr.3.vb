@@ -151,9 +151,9 @@ Partial Public Class bAccountTypeBr
                 .Item("IntroEligiblePeriod") = Me.IntroEligiblePeriod
             End With
 		Catch Excep As Exception
-			' Every failure is wrapped by VSTLError with the method and module name and thrown
+			' Every failure is wrapped by LANVOVEXError with the method and module name and thrown
 			' again. Callers never get False for an error.
-			Throw VSTLError(Excep, "FillRs", gModuleName)
+			Throw LANVOVEXError(Excep, "FillRs", gModuleName)
 		End Try
 	End Sub
 
@@ -189,7 +189,7 @@ Partial Public Class bAccountTypeBr
             End If
             dataObj = Nothing
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetRecord", gModuleName)
+            Throw LANVOVEXError(Excep, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -240,7 +240,7 @@ Partial Public Class bAccountTypeBr
             End If
             dataObj = Nothing
         Catch Excep As Exception
-            Throw VSTLError(Excep, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(Excep, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -252,7 +252,7 @@ Partial Public Class bAccountTypeBr
             Dim dataObj As New dAccountTypeBR()
             GetNextFDRNoForAlpha = dataObj.GetNextFDRNoForAlpha(pReceiptAlpha, pBranchCode, pAcType)
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetNextFDRNoForAlpha", gModuleName)
+            Throw LANVOVEXError(Excep, "GetNextFDRNoForAlpha", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -264,7 +264,7 @@ Partial Public Class bAccountTypeBr
             Dim dataObj As New dAccountTypeBR()
             Return dataObj.GetValidListForAcOpening(pBranchId, vWorkingDate, Nothing, customerBaseType)
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetValidListForAcOpening", gModuleName)
+            Throw LANVOVEXError(Excep, "GetValidListForAcOpening", gModuleName)
         End Try
     End Function
 #End Region

@@ -27,9 +27,9 @@ Partial Public Class bAccountTypeBr
             Return New dAccountTypeBR().GetValidListOfMemAcTypesForAcOpening(pBranchId, pWorkingdate, pCurrencyCode, customerBaseType)
 
         Catch exp As Exception
-            ' Failures from the data layer are rethrown through VSTLError with the method name,
+            ' Failures from the data layer are rethrown through LANVOVEXError with the method name,
             ' not swallowed.
-            Throw VSTLError(exp, "GetValidListOfMemAcTypesForAcOpening", gModuleName)
+            Throw LANVOVEXError(exp, "GetValidListOfMemAcTypesForAcOpening", gModuleName)
         End Try
     End Function
     Public Function GetValidListForAcOpening(ByVal pBranchId As Integer, ByVal pWorkingdate As DateTime, ByVal pCurrencyCode As String, Optional ByVal customerBaseType As Int16 = 0) As DataTable
@@ -37,7 +37,7 @@ Partial Public Class bAccountTypeBr
             Return New dAccountTypeBR().GetValidListForAcOpening(pBranchId, pWorkingdate, pCurrencyCode, customerBaseType)
 
         Catch exp As Exception
-            Throw VSTLError(exp, "GetValidListForAcOpening", gModuleName)
+            Throw LANVOVEXError(exp, "GetValidListForAcOpening", gModuleName)
         End Try
     End Function
     '****************************************************************************
@@ -49,7 +49,7 @@ Partial Public Class bAccountTypeBr
             Return New dAccountTypeBR().GetValidListForAcOpeningCFA(pBranchId, pWorkingdate, pCurrencyCode, customerBaseType)
 
         Catch exp As Exception
-            Throw VSTLError(exp, "GetValidListForAcOpeningForCFA", gModuleName)
+            Throw LANVOVEXError(exp, "GetValidListForAcOpeningForCFA", gModuleName)
         End Try
     End Function
 
@@ -105,7 +105,7 @@ Partial Public Class bAccountTypeBr
             Return True
 
         Catch exp As Exception
-            Throw VSTLError(exp, "IsValid", gModuleName)
+            Throw LANVOVEXError(exp, "IsValid", gModuleName)
         Finally
             ' Runs on every return path, so the head-office object is disposed even after an early
             ' return.
@@ -189,7 +189,7 @@ Partial Public Class bAccountTypeBr
 			End If
 			IsValidSt_EndDate = mRtn
 		Catch exp As Exception
-			Throw VSTLError(exp, "IsValidSt_EndDate", gModuleName)
+			Throw LANVOVEXError(exp, "IsValidSt_EndDate", gModuleName)
 		Finally
 			'UPGRADE_NOTE: Object bActypeCls may not be destroyed until it is garbage collected. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6E35BFF6-CD74-4B09-9689-3E1A43DF8969"'
 			bActypeCls = Nothing
@@ -210,7 +210,7 @@ Partial Public Class bAccountTypeBr
             End If
 
         Catch exp As Exception
-            Throw VSTLError(exp, "SetHOParameters", gModuleName)
+            Throw LANVOVEXError(exp, "SetHOParameters", gModuleName)
         Finally
             'UPGRADE_NOTE: Object bActypeCls may not be destroyed until it is garbage collected. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6E35BFF6-CD74-4B09-9689-3E1A43DF8969"'
             bActypeCls = Nothing
@@ -225,7 +225,7 @@ Partial Public Class bAccountTypeBr
             Return New dAccountTypeBR().GetValidAcTypeListByBaseType(pBranchId, vWorkingDate, pBaseType, pCurrencyCode, pSchemeNature)
 
         Catch exp As Exception
-            Throw VSTLError(exp, "GetValidAcTypeListByBaseType", gModuleName)
+            Throw LANVOVEXError(exp, "GetValidAcTypeListByBaseType", gModuleName)
         End Try
     End Function
 
@@ -240,7 +240,7 @@ Partial Public Class bAccountTypeBr
             UpdateLastAccountNumber = New dAccountTypeBR().UpdateLastAccountNumber(AcType, BranchCode, pCurrencyCode, LastAccountNo)
 
         Catch exp As Exception
-            Throw VSTLError(exp, "UpdateLastAccountNumber", gModuleName)
+            Throw LANVOVEXError(exp, "UpdateLastAccountNumber", gModuleName)
         End Try
     End Function
 
@@ -259,7 +259,7 @@ Partial Public Class bAccountTypeBr
             End If
 
         Catch exp As Exception
-            Throw VSTLError(exp, "IsLateIntApplicable", gModuleName)
+            Throw LANVOVEXError(exp, "IsLateIntApplicable", gModuleName)
         End Try
     End Function
 
@@ -269,7 +269,7 @@ Partial Public Class bAccountTypeBr
             Return New dAccountTypeBR().GetSocietyAccounts(pBranchId, pCurrencyCode, pMemAcType)
 
         Catch exp As Exception
-            Throw VSTLError(exp, "GetSocietyAccounts", gModuleName)
+            Throw LANVOVEXError(exp, "GetSocietyAccounts", gModuleName)
         End Try
     End Function
 
@@ -279,7 +279,7 @@ Partial Public Class bAccountTypeBr
             Return New dAccountTypeBR().IsSilentIntApplicable(AcType, BranchCode, pCurrencyCode)
 
         Catch exp As Exception
-            Throw VSTLError(exp, "IsSilentIntApplicable", gModuleName)
+            Throw LANVOVEXError(exp, "IsSilentIntApplicable", gModuleName)
         End Try
     End Function
 

@@ -832,10 +832,10 @@ Partial Public Class bAccountTypeBr
 
         Catch ex As Exception
             ' Any failure, whether from reading the row, from the currency lookup or from
-            ' AddChanges, is wrapped by basGen.VSTLError with the method name and gModuleName and
+            ' AddChanges, is wrapped by basGen.LANVOVEXError with the method name and gModuleName and
             ' then rethrown. Nothing here takes back entries already passed to AddChanges before
             ' the failure, and nothing resets bDataChanged.
-            Throw basGen.VSTLError(ex, "RecordChanges", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
     End Sub
 

@@ -17,7 +17,7 @@ Partial Public Class bAccountTypeBr
         Try
             GetCorrectionBatchID = lBrNn.NextNumber(RunningNumbersEnum.CorrectionBatch)
         Catch EX As Exception
-            Throw VSTLError(EX, "GetCorrectionBatchId", gModuleName)
+            Throw LANVOVEXError(EX, "GetCorrectionBatchId", gModuleName)
         End Try
     End Function
     'End of changes done on 111002
@@ -30,7 +30,7 @@ Partial Public Class bAccountTypeBr
             ' through unchanged with branch, date and currency.
             Return dAccountType.GetValidListForAcOpeningKDCB(pBranchId, pWorkingdate, pCurrencyCode, customerBaseType, mSecType)
         Catch EX As Exception
-            Throw VSTLError(EX, "GetValidListForAcOpening", gModuleName)
+            Throw LANVOVEXError(EX, "GetValidListForAcOpening", gModuleName)
         End Try
     End Function
 

@@ -39,7 +39,7 @@ Partial Public Class bAccounts
 EventExitSub:
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidPPFAccount", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidPPFAccount", gModuleName)
         End Try
     End Function
 
@@ -88,7 +88,7 @@ EventExitSub:
             objIntIntRatePickUpGen = Nothing
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetIntRatePickupList_DrInt", gModuleName)
+            Throw LANVOVEXError(ex, "GetIntRatePickupList_DrInt", gModuleName)
         End Try
     End Function
 
@@ -136,7 +136,7 @@ EventExitSub:
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDataForChqBkPrint", gModuleName)
+            Throw LANVOVEXError(ex, "GetDataForChqBkPrint", gModuleName)
         End Try
     End Function
 
@@ -161,7 +161,7 @@ EventExitSub:
             CustomerValidToAuthoriseAc = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CustomerValidToAuthoriseAc", gModuleName)
+            Throw LANVOVEXError(ex, "CustomerValidToAuthoriseAc", gModuleName)
         End Try
     End Function
     Public Function GetCustomerAddressListForPartyStmt(ByVal pBranchCode As Integer, ByVal pFromAc As Double, ByVal pToAc As Double, ByVal pCloseInd As Short) As DataTable
@@ -170,7 +170,7 @@ EventExitSub:
             GetCustomerAddressListForPartyStmt = rsAccounts.GetCustomerAddressListForPartyStmt(pBranchCode, pFromAc, pToAc, pCloseInd, False)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCustomerAddressListForPartyStmt", gModuleName)
+            Throw LANVOVEXError(ex, "GetCustomerAddressListForPartyStmt", gModuleName)
         End Try
     End Function
 
@@ -230,7 +230,7 @@ EventExitSub:
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "ApplyGlobalCrRatePatternToAcs", gModuleName)
+            Throw LANVOVEXError(ex, "ApplyGlobalCrRatePatternToAcs", gModuleName)
         End Try
     End Function
 
@@ -255,7 +255,7 @@ EventExitSub:
 EventExitSub:
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOnlyAccountsRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetOnlyAccountsRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -266,7 +266,7 @@ EventExitSub:
             Dim rsAccounts As New CBSData.dAccounts
             GetBankAccountsList = rsAccounts.GetBankAccountsList(pAcType, pAcNature)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBankAccountsList", gModuleName)
+            Throw LANVOVEXError(ex, "GetBankAccountsList", gModuleName)
         End Try
     End Function
 
@@ -275,7 +275,7 @@ EventExitSub:
             Dim rsAccounts As New CBSData.dAccounts
             GetAcListForStmtByBaseType = rsAccounts.GetAcListForStmtByBaseType(pBaseType, pBranchCode, pCurrencyCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcListForStmtByBaseType", gModuleName)
+            Throw LANVOVEXError(ex, "GetAcListForStmtByBaseType", gModuleName)
         End Try
     End Function
 

@@ -294,7 +294,7 @@ SkipIBTrnLmtRec:
             Return True
 Err_Handler:
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateInternetBankingDetails", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateInternetBankingDetails", gModuleName)
         Finally
             iUsr = Nothing
             iMnuRts = Nothing
@@ -309,7 +309,7 @@ Err_Handler:
             Dim lAccounts As New dAccounts
             Return lAccounts.GetAcListToActivateEBankingByCustID(pCustomerNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcListToActivateEBankingByCustID", gModuleName)
+            Throw LANVOVEXError(ex, "GetAcListToActivateEBankingByCustID", gModuleName)
         End Try
     End Function
 
@@ -320,7 +320,7 @@ Err_Handler:
             ' cannot change it.
             Return lAccounts.GetAcStmtListView(pFromAcType, pToAcType, pFromBrCode, pToBrCode, (pOrderSel))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcStmtListView", gModuleName)
+            Throw LANVOVEXError(ex, "GetAcStmtListView", gModuleName)
         End Try
     End Function
 
@@ -348,7 +348,7 @@ Err_Handler:
                                         pWorkingDate)
             Return LrdResultData
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcStmtListViewByCurrencyCode", gModuleName)
+            Throw LANVOVEXError(ex, "GetAcStmtListViewByCurrencyCode", gModuleName)
         End Try
     End Function
 
@@ -375,7 +375,7 @@ Err_Handler:
                                         pWorkingDate, pFromDataCtr)
             Return LrdResultData
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcStmtListViewByCurrencyCode", gModuleName)
+            Throw LANVOVEXError(ex, "GetAcStmtListViewByCurrencyCode", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -421,7 +421,7 @@ Err_Handler:
                 End With
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckAndGenCustGuaranteeLine", gModuleName)
+            Throw LANVOVEXError(ex, "CheckAndGenCustGuaranteeLine", gModuleName)
         End Try
     End Function
 
@@ -439,7 +439,7 @@ Err_Handler:
             ldlResult = lsdAccount.GetAcnoDetailsByAcnoCardNo(pAcnoCardNo, pAcno, pBaseType, pAcnoName, pAcnoCurrency, pCustNo)
             Return ldlResult
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcnoDetailsByAcnoCardNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetAcnoDetailsByAcnoCardNo", gModuleName)
         End Try
 
     End Function
@@ -480,7 +480,7 @@ Err_Handler:
             Return blnResult
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCashOnHandDetails", gModuleName)
+            Throw LANVOVEXError(ex, "GetCashOnHandDetails", gModuleName)
         Finally
             lrdCOH = Nothing
             lsdCOH = Nothing
@@ -513,7 +513,7 @@ Err_Handler:
                 End If
             End If
             ' CInt throws an overflow for customer numbers outside the Integer range, and the
-            ' error is rethrown through VSTLError.
+            ' error is rethrown through LANVOVEXError.
             If lCust.IsValidCustomer(CInt(lCustNo), 11, Nothing, False, False) = False Then
                 pOutError = lCust.ErrorStr
                 Return Nothing
@@ -526,7 +526,7 @@ Err_Handler:
             End If
             Return lrdThisCust
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckAndGetAcListByCustIDForModify", gModuleName)
+            Throw LANVOVEXError(ex, "CheckAndGetAcListByCustIDForModify", gModuleName)
         Finally
             ' Clearing the local here does not affect the table already returned.
             lrdThisCust = Nothing

@@ -93,7 +93,7 @@ Partial Public Class bAccounts
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateCustomerChange", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateCustomerChange", gModuleName)
         End Try
     End Function
 	
@@ -194,7 +194,7 @@ Partial Public Class bAccounts
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidBGAccount", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidBGAccount", gModuleName)
         End Try
     End Function
 	
@@ -310,7 +310,7 @@ Partial Public Class bAccounts
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Create_UpdateBGAccount", gModuleName)
+            Throw LANVOVEXError(ex, "Create_UpdateBGAccount", gModuleName)
         End Try
 
     End Function
@@ -335,7 +335,7 @@ Partial Public Class bAccounts
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSpecificAcListByCustID", gModuleName)
+            Throw LANVOVEXError(ex, "GetSpecificAcListByCustID", gModuleName)
         End Try
 
     End Function
@@ -696,7 +696,7 @@ Partial Public Class bAccounts
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "isValidLoanRepSchd", gModuleName)
+            Throw LANVOVEXError(ex, "isValidLoanRepSchd", gModuleName)
         End Try
     End Function
 
@@ -737,7 +737,7 @@ Partial Public Class bAccounts
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "getSlabRates", gModuleName)
+            Throw LANVOVEXError(ex, "getSlabRates", gModuleName)
         End Try
     End Function
 	
@@ -756,7 +756,7 @@ Partial Public Class bAccounts
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPointerAcList", gModuleName)
+            Throw LANVOVEXError(ex, "GetPointerAcList", gModuleName)
         Finally
             obj = Nothing
         End Try

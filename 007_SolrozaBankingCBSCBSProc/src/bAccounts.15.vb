@@ -33,7 +33,7 @@ Partial Public Class bAccounts
                 End If
             Next
         Catch ex As Exception
-            VSTLError(ex, "GenerateAMLDataforDailyDepositAc", gModuleName)
+            LANVOVEXError(ex, "GenerateAMLDataforDailyDepositAc", gModuleName)
         Finally
             objic = Nothing
         End Try
@@ -178,7 +178,7 @@ Partial Public Class bAccounts
             Return True
         Catch ex As Exception
             ' After logging, the function falls through and returns False, the Boolean default.
-            VSTLError(ex, "CheckDrProcessingVoucher", gModuleName)
+            LANVOVEXError(ex, "CheckDrProcessingVoucher", gModuleName)
         End Try
     End Function
 

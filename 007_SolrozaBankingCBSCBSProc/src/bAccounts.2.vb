@@ -119,11 +119,11 @@ Partial Public Class bAccounts
                 mvarIsKYC = IIf(IsDBNull(.Rows(0)("IsKYC")), 0, .Rows(0)("IsKYC"))
             End With
         Catch exErr
-            ' Any failure is rethrown through VSTLError, tagged with the method name and
+            ' Any failure is rethrown through LANVOVEXError, tagged with the method name and
             ' gModuleName. This includes an empty rsMain, a missing column or a failed conversion.
             ' Fields assigned before the failing line keep their new values, so the object can be
             ' left partly filled.
-            Throw VSTLError(exErr, "FillProperties", gModuleName)
+            Throw LANVOVEXError(exErr, "FillProperties", gModuleName)
         End Try
     End Sub
 

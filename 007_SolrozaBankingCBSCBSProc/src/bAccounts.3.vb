@@ -5,7 +5,7 @@ Imports System.Math
 Imports Solroza.Banking.CBS.CBSData
 Imports Solroza.Banking.CBS.CBSEnums
 Imports Solroza.Banking.CBS.Enums
-Imports Solroza.Banking.CBS.CBSBusiness.BusinessCommon
+Imports Solroza.Banking.CBS.CBSProc.BusinessCommon
 Imports Solroza.Banking.CBS.CBSBusiness.BusinessEnum
 
 #End Region
@@ -141,7 +141,7 @@ Partial Public Class bAccounts
                 .Rows(0)("IsKYC") = mvarIsKYC
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
 
     End Sub
@@ -175,7 +175,7 @@ Partial Public Class bAccounts
             Introducer = New bIntroducer
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "NewAccountInitialise", gModuleName)
+            Throw LANVOVEXError(ex, "NewAccountInitialise", gModuleName)
         End Try
 
     End Function
@@ -439,7 +439,7 @@ TerminateScript:
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
 
     End Function
@@ -454,7 +454,7 @@ TerminateScript:
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkSetComplete", gModuleName)
+            Throw LANVOVEXError(ex, "MarkSetComplete", gModuleName)
         End Try
 
     End Function
@@ -511,7 +511,7 @@ TerminateScript:
 TerminateScript:
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "SaveDailyDepositEntry", gModuleName)
+            Throw LANVOVEXError(ex, "SaveDailyDepositEntry", gModuleName)
         End Try
 
     End Function

@@ -229,7 +229,7 @@ NotEligibleForAOS:
             SaveGeneralDetails = True
             Return SaveGeneralDetails
         Catch objExp As Exception
-            Throw VSTLError(objExp, gstrFunctionName, gModuleName)
+            Throw LANVOVEXError(objExp, gstrFunctionName, gModuleName)
         Finally
 
         End Try
@@ -312,7 +312,7 @@ NotEligibleForAOS:
 NotEligibleForAOS:
             Return SaveJointNames
         Catch objExp As Exception
-            Throw VSTLError(objExp, gstrFunctionName, gModuleName)
+            Throw LANVOVEXError(objExp, gstrFunctionName, gModuleName)
         End Try
     End Function
 
@@ -364,7 +364,7 @@ NotEligibleForAOS:
 
             Return SaveNominees
         Catch objExp As Exception
-            Throw VSTLError(objExp, gstrFunctionName, gModuleName)
+            Throw LANVOVEXError(objExp, gstrFunctionName, gModuleName)
         End Try
     End Function
 
@@ -458,7 +458,7 @@ NotEligibleForAOS:
             'next processes are still controlled
             Return SaveSignatories
         Catch objExp As Exception
-            Throw VSTLError(objExp, gstrFunctionName, gModuleName)
+            Throw LANVOVEXError(objExp, gstrFunctionName, gModuleName)
         End Try
     End Function
 
@@ -526,7 +526,7 @@ NotEligibleForAOS:
 
             Return SavePowerofAttorney
         Catch objExp As Exception
-            Throw VSTLError(objExp, gstrFunctionName, gModuleName)
+            Throw LANVOVEXError(objExp, gstrFunctionName, gModuleName)
         End Try
     End Function
 
@@ -594,7 +594,7 @@ NotEligibleForAOS:
             Return SaveStatCodes
 
         Catch objExp As Exception
-            Throw VSTLError(objExp, gstrFunctionName, gModuleName)
+            Throw LANVOVEXError(objExp, gstrFunctionName, gModuleName)
         End Try
     End Function
 
@@ -656,7 +656,7 @@ NotEligibleForAOS:
             'next processes are still controlled
             Return SaveSuretyNames
         Catch objExp As Exception
-            Throw VSTLError(objExp, gstrFunctionName, gModuleName)
+            Throw LANVOVEXError(objExp, gstrFunctionName, gModuleName)
         End Try
     End Function
 
@@ -693,7 +693,7 @@ NotEligibleForAOS:
 
             Return SaveLoanRefNames
         Catch objExp As Exception
-            Throw VSTLError(objExp, gstrFunctionName, gModuleName)
+            Throw LANVOVEXError(objExp, gstrFunctionName, gModuleName)
         End Try
     End Function
 
@@ -870,7 +870,7 @@ NotEligibleForAOS:
 
 
         Catch objExp As Exception
-            Throw VSTLError(objExp, "IsValidInterestDetails", gModuleName)
+            Throw LANVOVEXError(objExp, "IsValidInterestDetails", gModuleName)
         Finally
             objOltherAc = Nothing
             oAcType = Nothing
@@ -903,7 +903,7 @@ NotEligibleForAOS:
 
             Exit Function
         Catch objExp As Exception
-            Throw VSTLError(objExp, gstrFunctionName, gModuleName)
+            Throw LANVOVEXError(objExp, gstrFunctionName, gModuleName)
         End Try
 
     End Function

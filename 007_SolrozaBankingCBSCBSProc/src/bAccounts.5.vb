@@ -56,7 +56,7 @@ Partial Public Class bAccounts
             End If
             Return SavePenalIntCalcuation
         Catch ex As Exception
-            Throw VSTLError(ex, "SavePenalIntCalcuation", gModuleName)
+            Throw LANVOVEXError(ex, "SavePenalIntCalcuation", gModuleName)
         End Try
     End Function
 
@@ -99,7 +99,7 @@ Partial Public Class bAccounts
             End If
             Return UpdatePreviousRateRecord
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdatePreviousRateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "UpdatePreviousRateRecord", gModuleName)
         End Try
     End Function
 
@@ -147,7 +147,7 @@ Partial Public Class bAccounts
             End If
             Return SaveTDLinkDetails
         Catch ex As Exception
-            Throw VSTLError(ex, "SaveTDLinkDetails", gModuleName)
+            Throw LANVOVEXError(ex, "SaveTDLinkDetails", gModuleName)
         End Try
     End Function
 
@@ -160,7 +160,7 @@ Partial Public Class bAccounts
             SaveNPADetails = Me.InsertUpdateRecord(EnumClass.DataUpdateEnum.Edit)
             Return SaveNPADetails
         Catch ex As Exception
-            Throw VSTLError(ex, "SaveNPADetails", gModuleName)
+            Throw LANVOVEXError(ex, "SaveNPADetails", gModuleName)
         End Try
     End Function
 
@@ -187,7 +187,7 @@ Partial Public Class bAccounts
                 strRtnMsg = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.AccountResource, "Msg0071"), dblPayToAcno)  '"Account Opening process is yet to complete"
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidPayToAcno", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidPayToAcno", gModuleName)
         End Try
     End Function
 
@@ -200,7 +200,7 @@ Partial Public Class bAccounts
             dAc = New CBSData.dAccounts
             GetListByCustomerID = dAc.GetListByCustomerID(lngCustId, pBrCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByCustomerID", gModuleName)
+            Throw LANVOVEXError(ex, "GetListByCustomerID", gModuleName)
         End Try
     End Function
 
@@ -216,7 +216,7 @@ Partial Public Class bAccounts
                 GetListByAcType = dAc.GetListByAcType(plngAcType, plngToAcType, plngFrBranch, plngToBranch, pdblFromAcNo, pdblToAcNo, pCurrencyCode)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByAcType", gModuleName)
+            Throw LANVOVEXError(ex, "GetListByAcType", gModuleName)
         End Try
     End Function
 
@@ -234,7 +234,7 @@ Partial Public Class bAccounts
                 GetListByAcTypeFordeposit = dAc.GetListByAcTypeFordeposit(plngAcType, plngToAcType, plngFrBranch, plngToBranch, pdblFromAcNo, pdblToAcNo, pCurrencyCode, pFDIntFreq, Date.MinValue, pIsTDSRateDirect, False, Nothing)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByAcTypeFordeposit", gModuleName)
+            Throw LANVOVEXError(ex, "GetListByAcTypeFordeposit", gModuleName)
         End Try
     End Function
 
@@ -271,7 +271,7 @@ Partial Public Class bAccounts
             End If
             dCustomer = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "SetMinorProperties", gModuleName)
+            Throw LANVOVEXError(ex, "SetMinorProperties", gModuleName)
         End Try
     End Sub
 
@@ -321,7 +321,7 @@ Partial Public Class bAccounts
             End If
             dCustomer = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "SetCustomerRelatedProperties", gModuleName)
+            Throw LANVOVEXError(ex, "SetCustomerRelatedProperties", gModuleName)
         End Try
     End Sub
     Public Function GetDirectory(ByRef StartAccountType As Short, ByRef EndAccountType As Short, Optional ByRef SearchName As Object = Nothing, Optional ByRef SearchPosition As Object = Nothing, Optional ByRef AccountStatus As Object = Nothing) As DataTable
@@ -356,7 +356,7 @@ Partial Public Class bAccounts
             End If
             Return GetDirectory
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDirectory", gModuleName)
+            Throw LANVOVEXError(ex, "GetDirectory", gModuleName)
         Finally
             dAC = Nothing
         End Try
@@ -386,7 +386,7 @@ Partial Public Class bAccounts
             dAC = New CBSData.dAccounts
             Return dAC.GetDirectory(StartAccountType, EndAccountType, mstrSearchName, mintSearchPosition, AccountStatus, "", False, False, 0)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDirectoryByStatus", gModuleName)
+            Throw LANVOVEXError(ex, "GetDirectoryByStatus", gModuleName)
         Finally
             dAC = Nothing
         End Try
@@ -447,7 +447,7 @@ Partial Public Class bAccounts
 
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "ExcessBalanceList", gModuleName)
+            Throw LANVOVEXError(ex, "ExcessBalanceList", gModuleName)
         End Try
     End Function
 
@@ -466,7 +466,7 @@ Partial Public Class bAccounts
             dac = New CBSData.dAccounts
             Return dac.GetList(intListOpt, BranchCode, BaseType)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 
@@ -478,7 +478,7 @@ Partial Public Class bAccounts
             dAC = New CBSData.dAccounts()
             Return dAC.GetAcAlpha_Name_Currency(pAcno, poutAcAlpha, poutName, poutCurrency)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcAlpha_Name_Currency", gModuleName)
+            Throw LANVOVEXError(ex, "GetAcAlpha_Name_Currency", gModuleName)
         Finally
         End Try
     End Function
@@ -488,7 +488,7 @@ Partial Public Class bAccounts
             Dim strReturnString As String = get_gAccountName(pAccountNumber)
             Return strReturnString
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOnlyName", gModuleName)
+            Throw LANVOVEXError(ex, "GetOnlyName", gModuleName)
         Finally
         End Try
     End Function
@@ -538,7 +538,7 @@ Partial Public Class bAccounts
             GetRecordAll = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordAll", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordAll", gModuleName)
         Finally
         End Try
     End Function
@@ -550,7 +550,7 @@ Partial Public Class bAccounts
             GetTotalLienAmount = bLien.GetTotalLienAmount(dblAcNo, DepositNumber)
             bLien = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTotalLienAmount", gModuleName)
+            Throw LANVOVEXError(ex, "GetTotalLienAmount", gModuleName)
         End Try
     End Function
 #End Region
@@ -569,7 +569,7 @@ Partial Public Class bAccounts
             vAccount = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckAccountForSameCustomerAndAccountType", gModuleName)
+            Throw LANVOVEXError(ex, "CheckAccountForSameCustomerAndAccountType", gModuleName)
         End Try
     End Function
 

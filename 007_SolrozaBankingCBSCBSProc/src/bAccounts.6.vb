@@ -500,7 +500,7 @@ Partial Public Class bAccounts
         Catch ex As Exception
             ' Any failure is wrapped with the method and module name and thrown again. The Finally
             ' block still releases the working objects.
-            Throw VSTLError(ex, "Pass", gModuleName)
+            Throw LANVOVEXError(ex, "Pass", gModuleName)
         Finally
             If Not oRs Is Nothing Then
                 oRs.Rows.Clear()

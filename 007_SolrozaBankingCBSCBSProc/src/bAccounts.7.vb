@@ -193,7 +193,7 @@ Partial Public Class bAccounts
             objCh = Nothing
             objAc = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "Reject", gModuleName)
+            Throw LANVOVEXError(ex, "Reject", gModuleName)
         Finally
             If Not dtMultiCurrAcs Is Nothing Then
                 dtMultiCurrAcs.Rows.Clear()
@@ -266,7 +266,7 @@ Partial Public Class bAccounts
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "isCustomerCrLineExists", gModuleName)
+            Throw LANVOVEXError(ex, "isCustomerCrLineExists", gModuleName)
         End Try
 
     End Function
@@ -340,7 +340,7 @@ Partial Public Class bAccounts
             Me.InsertUpdateRecord(DataUpdateEnum.Update)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "SetNextStmtPrintDate", gModuleName)
+            Throw LANVOVEXError(ex, "SetNextStmtPrintDate", gModuleName)
         End Try
     End Sub
 
@@ -358,7 +358,7 @@ Partial Public Class bAccounts
                 GetNextWeekDay = Date.FromOADate(GetNextWeekDay.ToOADate() + 1)
             Loop
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextWeekDay", gModuleName)
+            Throw LANVOVEXError(ex, "GetNextWeekDay", gModuleName)
         Finally
 
         End Try
@@ -371,7 +371,7 @@ Partial Public Class bAccounts
 
             JointNames = New bJointNamesColl()
             ' The result is always True; load failures surface only as exceptions wrapped by
-            ' VSTLError.
+            ' LANVOVEXError.
             GetJointRecords = True
             JointNames.GetRecords(dblAcNo, intDepNo)
 
@@ -398,7 +398,7 @@ Partial Public Class bAccounts
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetJointRecords", gModuleName)
+            Throw LANVOVEXError(ex, "GetJointRecords", gModuleName)
         End Try
     End Function
 
@@ -416,7 +416,7 @@ Partial Public Class bAccounts
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNomineesRecords", gModuleName)
+            Throw LANVOVEXError(ex, "GetNomineesRecords", gModuleName)
         End Try
 
     End Function
@@ -435,7 +435,7 @@ Partial Public Class bAccounts
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPowerOfAttorneyRecords", gModuleName)
+            Throw LANVOVEXError(ex, "GetPowerOfAttorneyRecords", gModuleName)
         End Try
     End Function
 
@@ -453,7 +453,7 @@ Partial Public Class bAccounts
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRemarksRecords", gModuleName)
+            Throw LANVOVEXError(ex, "GetRemarksRecords", gModuleName)
         End Try
     End Function
 
@@ -471,7 +471,7 @@ Partial Public Class bAccounts
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSignatoriesRecords", gModuleName)
+            Throw LANVOVEXError(ex, "GetSignatoriesRecords", gModuleName)
         End Try
     End Function
 
@@ -489,7 +489,7 @@ Partial Public Class bAccounts
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSuretyRecords", gModuleName)
+            Throw LANVOVEXError(ex, "GetSuretyRecords", gModuleName)
         End Try
     End Function
 
@@ -507,7 +507,7 @@ Partial Public Class bAccounts
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRepaymentScheduleRecords", gModuleName)
+            Throw LANVOVEXError(ex, "GetRepaymentScheduleRecords", gModuleName)
         End Try
     End Function
 

@@ -33,7 +33,7 @@ Partial Public Class bAccounts : Inherits BusinessCommon : Implements IDisposabl
 
         Catch ex As Exception
             ' Errors are rethrown wrapped with the method and module name.
-            Throw VSTLError(ex, "GetDisbursementRecords", gModuleName)
+            Throw LANVOVEXError(ex, "GetDisbursementRecords", gModuleName)
         End Try
 
     End Function
@@ -53,7 +53,7 @@ Partial Public Class bAccounts : Inherits BusinessCommon : Implements IDisposabl
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetStatisticalCodesRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetStatisticalCodesRecord", gModuleName)
         End Try
 
     End Function
@@ -72,7 +72,7 @@ Partial Public Class bAccounts : Inherits BusinessCommon : Implements IDisposabl
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLoanDetailsRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetLoanDetailsRecord", gModuleName)
         End Try
     End Function
     Public Function GetDailyDepositRecord(ByVal iMode As Enums.EnumClass.AccountGetOptionsEnum, ByVal dblAcNo As Double) As Boolean
@@ -95,7 +95,7 @@ Partial Public Class bAccounts : Inherits BusinessCommon : Implements IDisposabl
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDailyDepositRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetDailyDepositRecord", gModuleName)
         End Try
 
     End Function
@@ -173,7 +173,7 @@ Partial Public Class bAccounts : Inherits BusinessCommon : Implements IDisposabl
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetGeneralDetailsRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetGeneralDetailsRecord", gModuleName)
         End Try
 
     End Function
@@ -205,7 +205,7 @@ Partial Public Class bAccounts : Inherits BusinessCommon : Implements IDisposabl
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetChargesDetailsRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetChargesDetailsRecord", gModuleName)
         End Try
     End Function
     Public Function GetPenalIntCalcRecord(ByVal iMode As Enums.EnumClass.AccountGetOptionsEnum, ByVal dblAcNo As Double) As Boolean
@@ -226,7 +226,7 @@ Partial Public Class bAccounts : Inherits BusinessCommon : Implements IDisposabl
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPenalIntCalcRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetPenalIntCalcRecord", gModuleName)
         End Try
     End Function
     Public Function GetTDLinkRecord(ByVal iMode As Enums.EnumClass.AccountGetOptionsEnum, ByVal dblAcNo As Double) As Boolean
@@ -256,7 +256,7 @@ Partial Public Class bAccounts : Inherits BusinessCommon : Implements IDisposabl
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTDLinkRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetTDLinkRecord", gModuleName)
         End Try
 
     End Function
@@ -266,7 +266,7 @@ Partial Public Class bAccounts : Inherits BusinessCommon : Implements IDisposabl
             Dim MyRecord As New bInterestPaymentDetail
             GetIntPayDetails = MyRecord.GetList(dblAcNo, Enums.EnumClass.InterestRateTypeEnum.AccountOperative)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetIntPayDetails", gModuleName)
+            Throw LANVOVEXError(ex, "GetIntPayDetails", gModuleName)
         End Try
     End Function
 
@@ -392,7 +392,7 @@ Partial Public Class bAccounts : Inherits BusinessCommon : Implements IDisposabl
             ' rate lookups returned.
             GetInterestDetailsRecord = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetInterestDetailsRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetInterestDetailsRecord", gModuleName)
 
         Finally
             MyRecord = Nothing
@@ -408,7 +408,7 @@ Partial Public Class bAccounts : Inherits BusinessCommon : Implements IDisposabl
             GetCorrectionBatchID = CInt(mybRunning.NextNumber(rType))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCorrectionBatchID", gModuleName)
+            Throw LANVOVEXError(ex, "GetCorrectionBatchID", gModuleName)
         End Try
     End Function
 
@@ -432,7 +432,7 @@ Partial Public Class bAccounts : Inherits BusinessCommon : Implements IDisposabl
 
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCustomerBaseType", gModuleName)
+            Throw LANVOVEXError(ex, "GetCustomerBaseType", gModuleName)
         End Try
 
 

@@ -379,7 +379,7 @@ Partial Public Class bAccounts
             End With
             Exit Try
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidLoanDetails", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidLoanDetails", gModuleName)
         Finally
             crLimitAccount = Nothing
             crObjBankPara = Nothing
@@ -416,7 +416,7 @@ Partial Public Class bAccounts
             Next mIntLoop
             GetLoanInterestAmount = mdbllInterest
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLoanInterestAmount", gModuleName)
+            Throw LANVOVEXError(ex, "GetLoanInterestAmount", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -448,7 +448,7 @@ Partial Public Class bAccounts
             End With
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "getSlabRates", gModuleName)
+            Throw LANVOVEXError(ex, "getSlabRates", gModuleName)
         End Try
     End Function
 
@@ -512,7 +512,7 @@ Partial Public Class bAccounts
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidDisbursement", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidDisbursement", gModuleName)
         End Try
 
         Return mblnOkay
@@ -526,7 +526,7 @@ Partial Public Class bAccounts
             Dim obData As New dAccounts()
             Return obData.GetOnlyAcno_NameByCustId(lngCustId)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOnlyAcno_NameByCustId", gModuleName)
+            Throw LANVOVEXError(ex, "GetOnlyAcno_NameByCustId", gModuleName)
         End Try
 
     End Function

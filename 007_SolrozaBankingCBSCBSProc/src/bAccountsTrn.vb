@@ -176,7 +176,7 @@ Public Class bAccountsTrn
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidAccountForAcInfoTrn", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidAccountForAcInfoTrn", gModuleName)
         End Try
         Return IsVal
     End Function
@@ -287,7 +287,7 @@ Public Class bAccountsTrn
             blnIsValid = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAccountRecordForPartyStmt", gModuleName)
+            Throw LANVOVEXError(ex, "GetAccountRecordForPartyStmt", gModuleName)
         Finally
             ObjdAccountstrn = Nothing
             ' The values have already been copied into the ByRef outputs, so the table can be
@@ -503,7 +503,7 @@ Public Class bAccountsTrn
             oTblFilter = TableWithoutCalcBal
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForPartyStatement", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForPartyStatement", gModuleName)
         Finally
             ObjdAccountstrn = Nothing
             ' Clearing this local does not affect the result, because oTblFilter still holds the

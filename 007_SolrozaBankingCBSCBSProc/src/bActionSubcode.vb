@@ -77,7 +77,7 @@ Public Class bActionSubcode
         Catch ex As Exception
             ' Every method wraps its errors with its own name and gModuleName before throwing them
             ' again.
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -96,7 +96,7 @@ Public Class bActionSubcode
                 .Rows(0).Item("Descr") = IIf(Descr = "", DBNull.Value, Descr)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -116,7 +116,7 @@ Public Class bActionSubcode
             End If
             objActionSubcodeD = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
 
 
@@ -158,7 +158,7 @@ Public Class bActionSubcode
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
 
         End Try
@@ -172,7 +172,7 @@ Public Class bActionSubcode
                 GetList = .GetList
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
 
         End Try
     End Function
@@ -185,7 +185,7 @@ Public Class bActionSubcode
             GetListByActionCode = objActionSubcodeD.GetListByActionCode(pActionCode)
             objActionSubcodeD = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByActionCode", gModuleName)
+            Throw LANVOVEXError(ex, "GetListByActionCode", gModuleName)
         Finally
 
 
@@ -206,7 +206,7 @@ Public Class bActionSubcode
         Catch ex As Exception
 
 
-            Throw VSTLError(ex, "AutoNo", gModuleName)
+            Throw LANVOVEXError(ex, "AutoNo", gModuleName)
         Finally
             objActionSubcodeD = Nothing
 
@@ -238,7 +238,7 @@ Public Class bActionSubcode
             End If
             
         Catch ex As Exception
-            Throw VSTLError(ex, "IsExisting", gModuleName)
+            Throw LANVOVEXError(ex, "IsExisting", gModuleName)
         Finally
             
         End Try
@@ -251,7 +251,7 @@ Public Class bActionSubcode
         Try
             GetCorrectionBatchID = objRunningNumbers.NextNumber(RunningNumbersEnum.BatchID_Correction)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCorrectionBatchId", gModuleName)
+            Throw LANVOVEXError(ex, "GetCorrectionBatchId", gModuleName)
 
         Finally
 

@@ -65,7 +65,7 @@ Public Class bActioncode : Inherits BusinessCommon
                 shortDescr = IIf(IsDBNull(.Rows(0).Item("shortDescr")), "", .Rows(0).Item("shortDescr"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     Private Sub FillRs()
@@ -78,7 +78,7 @@ Public Class bActioncode : Inherits BusinessCommon
                 .Rows(0).Item("shortDescr") = IIf(shortDescr = "", DBNull.Value, shortDescr)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     '++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++
@@ -105,7 +105,7 @@ Public Class bActioncode : Inherits BusinessCommon
             End If
             objData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
         Return bAns
 
@@ -148,7 +148,7 @@ Public Class bActioncode : Inherits BusinessCommon
             InsertUpdateRecord = bAns
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
 
     End Function
@@ -162,7 +162,7 @@ Public Class bActioncode : Inherits BusinessCommon
 
             Return dsMain
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 
@@ -176,7 +176,7 @@ Public Class bActioncode : Inherits BusinessCommon
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "AutoNo", gModuleName)
+            Throw LANVOVEXError(ex, "AutoNo", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -201,7 +201,7 @@ Public Class bActioncode : Inherits BusinessCommon
                 IsExisting = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsExisting", gModuleName)
+            Throw LANVOVEXError(ex, "IsExisting", gModuleName)
         End Try
 
     End Function
@@ -242,7 +242,7 @@ Public Class bActioncode : Inherits BusinessCommon
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
 
     End Sub
@@ -259,7 +259,7 @@ Public Class bActioncode : Inherits BusinessCommon
         Try
             GetCorrectionBatchID = cRNo.NextNumber(Enums.EnumClass.RunningNumbersEnum.Correction_BatchID)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCorrectionBatchId", gModuleName)
+            Throw LANVOVEXError(ex, "GetCorrectionBatchId", gModuleName)
         End Try
 
     End Function

@@ -138,7 +138,7 @@ Public Class bAgentAccountMapping
 		Catch ex As Exception
 			' Wraps the error with the method and module name before rethrowing. Every method in
 			' this class does the same.
-			Throw VSTLError(ex, "FillProperties", g_modName)
+			Throw LANVOVEXError(ex, "FillProperties", g_modName)
 		End Try
 	End Sub
 
@@ -162,7 +162,7 @@ Public Class bAgentAccountMapping
 				.Rows(0)("AuthorisedTime") = GetDateForDB(AuthorisedTime)
 			End With
 		Catch ex As Exception
-			Throw VSTLError(ex, "FillRs", g_modName)
+			Throw LANVOVEXError(ex, "FillRs", g_modName)
 		Finally
 			oldFunctions = Nothing
 		End Try
@@ -188,7 +188,7 @@ Public Class bAgentAccountMapping
 			End If
 			GetRecord = True
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetRecord", g_modName)
+			Throw LANVOVEXError(ex, "GetRecord", g_modName)
 		Finally
 			obj = Nothing
 		End Try
@@ -213,7 +213,7 @@ Public Class bAgentAccountMapping
 			FillRs()
 			InsertUpdateRecord = obj.InsertUpdateRecord(rsMain)
 		Catch ex As Exception
-			Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+			Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
 		Finally
 			obj = Nothing
 		End Try
@@ -224,7 +224,7 @@ Public Class bAgentAccountMapping
             Dim obj As New CBSData.dAgentAccountMapping
             GetList = obj.GetList(pBranchCode, pCondition)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         End Try
     End Function
 
@@ -233,7 +233,7 @@ Public Class bAgentAccountMapping
             Dim obj As New CBSData.dAgentAccountMapping
             GetTableStructure = obj.GetTableStructure()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTableStructure", g_modName)
+            Throw LANVOVEXError(ex, "GetTableStructure", g_modName)
         End Try
     End Function
 
@@ -242,7 +242,7 @@ Public Class bAgentAccountMapping
             Dim obj As New CBSData.dAgentAccountMapping
             GetAgentExistAccount = obj.GetAgentExistAccount(iAgentId, "")
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAgentExistAccount", g_modName)
+            Throw LANVOVEXError(ex, "GetAgentExistAccount", g_modName)
         End Try
     End Function
 
@@ -251,7 +251,7 @@ Public Class bAgentAccountMapping
             Dim obj As New CBSData.dAgentAccountMapping
             DeleteRecordForAgent = obj.DeleteRecordForAgent(iAgentId, "")
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteRecordForAgent", g_modName)
+            Throw LANVOVEXError(ex, "DeleteRecordForAgent", g_modName)
         End Try
     End Function
 
@@ -260,7 +260,7 @@ Public Class bAgentAccountMapping
             Dim obj As New CBSData.dAgentAccountMapping
             GetGridForAuthorisation = obj.GetGridForAuthorisation("")
         Catch ex As Exception
-            Throw VSTLError(ex, "GetGridForAuthorisation", g_modName)
+            Throw LANVOVEXError(ex, "GetGridForAuthorisation", g_modName)
         End Try
     End Function
 
@@ -269,7 +269,7 @@ Public Class bAgentAccountMapping
             Dim obj As New CBSData.dAgentAccountMapping
             GetAgentExistAccountForAuthorise = obj.GetAgentExistAccountForAuthorise(iAgentId, "")
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAgentExistAccountForAuthorise", g_modName)
+            Throw LANVOVEXError(ex, "GetAgentExistAccountForAuthorise", g_modName)
         End Try
     End Function
 
@@ -279,7 +279,7 @@ Public Class bAgentAccountMapping
             Dim obj As New CBSData.dAgentAccountMapping
             AuthorisRecordForAgent = obj.AuthorisRecordForAgent(iAgentId, iAuthorisedBy, iAuthorisedTime, "")
         Catch ex As Exception
-            Throw VSTLError(ex, "AuthorisRecordForAgent", g_modName)
+            Throw LANVOVEXError(ex, "AuthorisRecordForAgent", g_modName)
         End Try
     End Function
 
@@ -289,7 +289,7 @@ Public Class bAgentAccountMapping
             Dim obj As New CBSData.dAgentAccountMapping
             RejectRecordForAgent = obj.RejectRecordForAgent(iAgentId, iAuthorisedBy, iAuthorisedTime, "")
         Catch ex As Exception
-            Throw VSTLError(ex, "RejectRecordForAgent", g_modName)
+            Throw LANVOVEXError(ex, "RejectRecordForAgent", g_modName)
         End Try
     End Function
 

@@ -122,7 +122,7 @@ Public Class bAlertMaster : Inherits BusinessCommon
                 EntryNode = IIf(IsDBNull(.Rows(0).Item("EntryNode")), 0, .Rows(0).Item("EntryNode"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -144,7 +144,7 @@ Public Class bAlertMaster : Inherits BusinessCommon
                 .Rows(0).Item("EntryNode") = EntryNode
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -164,7 +164,7 @@ Public Class bAlertMaster : Inherits BusinessCommon
                 GetRecord = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -201,7 +201,7 @@ Public Class bAlertMaster : Inherits BusinessCommon
             End If
             pdAlertMaster = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -212,7 +212,7 @@ Public Class bAlertMaster : Inherits BusinessCommon
             GetList = pdAlertMaster.GetList()
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 
@@ -279,7 +279,7 @@ Public Class bAlertMaster : Inherits BusinessCommon
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
     End Sub
 

@@ -68,7 +68,7 @@ Public Class bAlertParameterLang
             End If
             newdAlertParameterLang = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
 
 
@@ -131,7 +131,7 @@ Public Class bAlertParameterLang
             End If
             InsertUpdateRecord = r
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             NewdAlertParameterLang = Nothing
         End Try
@@ -148,7 +148,7 @@ Public Class bAlertParameterLang
             rs = dsorterNew.GetList(Code)
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             dsorterNew = Nothing
             rs = Nothing

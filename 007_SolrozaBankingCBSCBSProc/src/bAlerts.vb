@@ -273,7 +273,7 @@ Public Class bAlerts
         Catch ex As Exception
             ' Errors from every member are rethrown wrapped, with the member name and module name
             ' attached.
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     Private Sub FillRs()
@@ -309,7 +309,7 @@ Public Class bAlerts
                 .Rows(0).Item("EmailSubject") = IIf(EmailSubject = "", DBNull.Value, EmailSubject)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     Public Function GetRecord(ByVal iAuto As Int32) As Boolean
@@ -327,7 +327,7 @@ Public Class bAlerts
             End If
             objAlerts = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
         Return vResult
     End Function
@@ -387,7 +387,7 @@ Public Class bAlerts
             objAlerts = Nothing
             Return vResult
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             objAlerts = Nothing
         End Try
@@ -403,7 +403,7 @@ Public Class bAlerts
             ' which is rethrown wrapped.
             Return (New CBSData.dAlerts(UseMobileServer)).GetPendingAlerts(AlertType, CustomerID, CLng(iAcno), PriorityType, ProviderCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPendingAlerts", gModuleName)
+            Throw LANVOVEXError(ex, "GetPendingAlerts", gModuleName)
         End Try
     End Function
 
@@ -420,7 +420,7 @@ Public Class bAlerts
             
             Return vResult
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateSendStatus", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateSendStatus", gModuleName)
         Finally
             objAlerts = Nothing
         End Try
@@ -437,7 +437,7 @@ Public Class bAlerts
             vResult = objData.SendPromoSchemeMessage(pFromCustNo, pToCustNo, pCustBaseType, pAcBaseType, pMessage, pEntryDate, pEntryNode, pOpr, pSendBy)
             objData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "SendPromoSchemeMessage", gModuleName)
+            Throw LANVOVEXError(ex, "SendPromoSchemeMessage", gModuleName)
         End Try
 
         Return vResult
@@ -454,7 +454,7 @@ Public Class bAlerts
             vResult = objData.IsAlertAlreadySent(pDailyAuto, pTrnDate)
             objData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "IsAlertAlreadySent", gModuleName)
+            Throw LANVOVEXError(ex, "IsAlertAlreadySent", gModuleName)
         End Try
 
         Return vResult

@@ -3,7 +3,7 @@ Option Explicit On
 Imports Solroza.Banking.CBS.CBSData.dAltFriday
 ''' <summary>
 ''' Business wrapper for the alternate Friday date settings. Each call uses a new dAltFriday and
-''' rethrows failures through VSTLError.
+''' rethrows failures through LANVOVEXError.
 ''' </summary>
 Public Class bAltFriday
     Inherits Solroza.Banking.CBS.CBSProc.BusinessCommon
@@ -23,7 +23,7 @@ Public Class bAltFriday
                 Return dasalt.FillFridayDateGrid(BaseDate)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "FillFridayDateGrid", gModuleName)
+            Throw LANVOVEXError(ex, "FillFridayDateGrid", gModuleName)
         End Try
     End Function
 
@@ -36,7 +36,7 @@ Public Class bAltFriday
             Dim dasalt As New Solroza.Banking.CBS.CBSData.dAltFriday
             Return dasalt.InsertUpdateData(nBASEDate, nFromDate, nToDate, nAmount)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateData", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateData", gModuleName)
         End Try
     End Function
 
@@ -48,7 +48,7 @@ Public Class bAltFriday
             Dim dasalt As New Solroza.Banking.CBS.CBSData.dAltFriday
             Return dasalt.DeleteBaseFriday(mP1)
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteBaseFriday", gModuleName)
+            Throw LANVOVEXError(ex, "DeleteBaseFriday", gModuleName)
         End Try
     End Function
 

@@ -133,7 +133,7 @@ Public Class bAmortiseAcNoPattern
                 PatternNo = IIf(IsDBNull(objRow.Rows(0)("PatternNo")), 0, objRow.Rows(0)("PatternNo"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -159,14 +159,14 @@ Public Class bAmortiseAcNoPattern
                 objRow.Rows(0)("PatternNo") = IIf(PatternNo = 0, DBNull.Value, PatternNo)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
     Public Sub SaveAll()
         Try
         Catch ex As Exception
-            Throw VSTLError(ex, "SaveAll", gModuleName)
+            Throw LANVOVEXError(ex, "SaveAll", gModuleName)
         End Try
     End Sub
 
@@ -186,7 +186,7 @@ Public Class bAmortiseAcNoPattern
             End If
             objdAmortiseAcNoPattern = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -205,7 +205,7 @@ Public Class bAmortiseAcNoPattern
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAcNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByAcNo", gModuleName)
         End Try
     End Function
 
@@ -233,7 +233,7 @@ Public Class bAmortiseAcNoPattern
             InsertUpdateRecord = objdAmortiseAcNoPattern.InsertUpdateRecord(rsMain)
             objdAmortiseAcNoPattern = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -284,7 +284,7 @@ Public Class bAmortiseAcNoPattern
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         End Try
     End Function
 

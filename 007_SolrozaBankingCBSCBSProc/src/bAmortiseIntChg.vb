@@ -217,7 +217,7 @@ Public Class bAmortiseIntChg
                 IsAmortised = IIf(IsDBNull(.Rows(0)("IsAmortised")), 0, .Rows(0)("IsAmortised"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -245,7 +245,7 @@ Public Class bAmortiseIntChg
                 .Rows(0)("IsAmortised") = IIf(IsAmortised = 0, System.DBNull.Value, IsAmortised)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -270,7 +270,7 @@ Public Class bAmortiseIntChg
 
             objData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -295,13 +295,13 @@ Public Class bAmortiseIntChg
             InsertUpdateRecord = objData.InsertUpdateRecord(rsMain)
             objData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
 
     ''' <summary>
-    ''' CDate throws if pForDate is not a date. The error is then wrapped by VSTLError like every
+    ''' CDate throws if pForDate is not a date. The error is then wrapped by LANVOVEXError like every
     ''' other failure here.
     ''' </summary>
     Public Function GetListToAmortiseForDate(pForDate As Object) As DataTable
@@ -309,7 +309,7 @@ Public Class bAmortiseIntChg
             Dim objData As New Solroza.Banking.CBS.CBSData.dAmortiseIntChg
             Return objData.GetListToAmortiseForDate(CDate(pForDate))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToAmortiseForDate", gModuleName)
+            Throw LANVOVEXError(ex, "GetListToAmortiseForDate", gModuleName)
         End Try
     End Function
 
@@ -439,7 +439,7 @@ Public Class bAmortiseIntChg
             End If
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertWithBreakUp", gModuleName)
+            Throw LANVOVEXError(ex, "InsertWithBreakUp", gModuleName)
         End Try
     End Function
 

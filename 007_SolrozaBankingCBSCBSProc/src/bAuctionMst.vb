@@ -378,7 +378,7 @@ Public Class bAuctionMst
             dr.Item("OldAuctionType") = IIf(mvarOldAuctionType <= 0, DBNull.Value, mvarOldAuctionType)
             dr.Item("OldRemarks") = IIf((mvarOldRemarks & "").Trim = "", DBNull.Value, mvarOldRemarks)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -397,7 +397,7 @@ Public Class bAuctionMst
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -448,7 +448,7 @@ Public Class bAuctionMst
             success = lAuctionMst.InsertUpdateRecord(rsMain)
             InsertUpdateRecord = success
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             lAuctionMst = Nothing
         End Try
@@ -463,7 +463,7 @@ Public Class bAuctionMst
             rsCustRel = New Solroza.Banking.CBS.CBSData.dAuctionMst
             GetAutoNo = rsCustRel.GetAutoNo()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAutoNo", g_modName)
+            Throw LANVOVEXError(ex, "GetAutoNo", g_modName)
         Finally
             rsCustRel = Nothing
         End Try
@@ -474,7 +474,7 @@ Public Class bAuctionMst
             lAuctionMst = New Solroza.Banking.CBS.CBSData.dAuctionMst
             GetList = lAuctionMst.GetList(pBranchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         Finally
             lAuctionMst = Nothing
         End Try
@@ -486,7 +486,7 @@ Public Class bAuctionMst
             lAuctionMst = New Solroza.Banking.CBS.CBSData.dAuctionMst
             GetListForBidEntry = lAuctionMst.GetListForBidEntry(pBranchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForBidEntry", g_modName)
+            Throw LANVOVEXError(ex, "GetListForBidEntry", g_modName)
         Finally
             lAuctionMst = Nothing
         End Try
@@ -498,7 +498,7 @@ Public Class bAuctionMst
             lAuctionMst = New Solroza.Banking.CBS.CBSData.dAuctionMst
             GetListForBidEntry = lAuctionMst.GetListForBidEntry(pBranchCode, AuctionDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForBidEntry", g_modName)
+            Throw LANVOVEXError(ex, "GetListForBidEntry", g_modName)
         Finally
             lAuctionMst = Nothing
         End Try
@@ -512,7 +512,7 @@ Public Class bAuctionMst
             lAuctionMst = New Solroza.Banking.CBS.CBSData.dAuctionMst
             GetUnAuthorisedList = lAuctionMst.GetUnAuthorisedList(pBranchCode, pSpr)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedList", g_modName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedList", g_modName)
         Finally
             lAuctionMst = Nothing
         End Try
@@ -523,7 +523,7 @@ Public Class bAuctionMst
             lAuctionMst = New Solroza.Banking.CBS.CBSData.dAuctionMst
             GetUnAuthorisedListOfBidderSelection = lAuctionMst.GetUnAuthorisedListOfBidderSelection(pBranchCode, pSpr)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedListOfBidderSelection", g_modName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedListOfBidderSelection", g_modName)
         Finally
             lAuctionMst = Nothing
         End Try
@@ -570,7 +570,7 @@ Public Class bAuctionMst
                 strError = "Record Not Found|"
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "Pass", g_modName)
+            Throw LANVOVEXError(ex, "Pass", g_modName)
         End Try
     End Function
     Public Function Reject(ByVal pCode As Integer, ByRef pSpr As Integer, ByVal pBranchCode As Integer) As Boolean
@@ -611,7 +611,7 @@ Public Class bAuctionMst
                 strError = GetBusinessMessage(BusinessResource.CommonResource, "Msg0028") & "|"
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "Reject", g_modName)
+            Throw LANVOVEXError(ex, "Reject", g_modName)
         End Try
     End Function
     Public Function PassForBidSelection(ByVal pCode As Integer, ByRef pSpr As Integer, ByVal pBranchCode As Integer) As Boolean
@@ -644,7 +644,7 @@ Public Class bAuctionMst
                 strError = "Record Not Found|"
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "PassForBidSelection", g_modName)
+            Throw LANVOVEXError(ex, "PassForBidSelection", g_modName)
         End Try
     End Function
     Public Function RejectForBidSelection(ByVal pCode As Integer, ByRef pSpr As Integer, ByVal pBranchCode As Integer) As Boolean
@@ -674,7 +674,7 @@ Public Class bAuctionMst
                 strError = "Record Not Found|"
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "RejectForBidSelection", g_modName)
+            Throw LANVOVEXError(ex, "RejectForBidSelection", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -686,7 +686,7 @@ Public Class bAuctionMst
             lAuctionMst = New Solroza.Banking.CBS.CBSData.dAuctionMst
             GetListForEdit = lAuctionMst.GetListForEdit(pBranchCode, pSpr)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForEdit", g_modName)
+            Throw LANVOVEXError(ex, "GetListForEdit", g_modName)
         Finally
             lAuctionMst = Nothing
         End Try

@@ -47,7 +47,7 @@ Public Class bAuthorisation
             End If
         Catch ex As Exception
             ' Any failure is rethrown wrapped with this method's name and the module name.
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
     Public Sub GetUnAuthoNoOfRecords(ByVal iBranchCode As Integer, ByRef OwnBranchRecords As Integer, ByRef OtherBranchRecords As Integer)
@@ -60,7 +60,7 @@ Public Class bAuthorisation
                 oAutho.GetUnAuthoNoOfRecords(iBranchCode, OwnBranchRecords, OtherBranchRecords)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthoNoOfRecords", gModuleName)
+            Throw LANVOVEXError(ex, "GetUnAuthoNoOfRecords", gModuleName)
         End Try
     End Sub
 End Class

@@ -2,7 +2,7 @@ Imports Solroza.Banking.CBS.Enums.EnumClass
 Imports Solroza.Banking.CBS.CBSData
 ''' <summary>
 ''' Thin wrapper over dAuthorizationMast. Each call creates a new data object and passes arguments
-''' and results through unchanged. Errors are rethrown via VSTLError with the module name.
+''' and results through unchanged. Errors are rethrown via LANVOVEXError with the module name.
 ''' </summary>
 Public Class bAuthorizationMast
     Inherits BusinessCommon
@@ -20,7 +20,7 @@ Public Class bAuthorizationMast
             UpdateRecord = odButtons.UpdateRecord(dt)
             odButtons = Nothing
         Catch Ex As Exception
-            Throw VSTLError(Ex, "UpdateRecord", gModuleName)
+            Throw LANVOVEXError(Ex, "UpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -30,7 +30,7 @@ Public Class bAuthorizationMast
             Dim odButtons As New dAuthorizationMast
             AuthorizationListRecord = odButtons.AuthorizationListRecord(Category)
         Catch Ex As Exception
-            Throw VSTLError(Ex, "UpdateRecord", gModuleName)
+            Throw LANVOVEXError(Ex, "UpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -42,7 +42,7 @@ Public Class bAuthorizationMast
             Dim odAuthorizationMast As New dAuthorizationMast
             GetRecord = odAuthorizationMast.GetRecord(OnlyRejectReason)
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(Ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -52,7 +52,7 @@ Public Class bAuthorizationMast
             Dim odAuthorizationMast As New dAuthorizationMast
             GetRejectionReasonRecord = odAuthorizationMast.GetRejectionReasonRecord(Progid)
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetRejectionReasonRecord", gModuleName)
+            Throw LANVOVEXError(Ex, "GetRejectionReasonRecord", gModuleName)
         End Try
     End Function
     Public Function GetRejectionReasonMapping(ByVal ProgId As Int64) As DataTable
@@ -60,7 +60,7 @@ Public Class bAuthorizationMast
             Dim odAuthorizationMast As New dAuthorizationMast
             GetRejectionReasonMapping = odAuthorizationMast.GetRejectionReasonMapping(ProgId)
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetRejectionReasonMapping", gModuleName)
+            Throw LANVOVEXError(Ex, "GetRejectionReasonMapping", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -71,7 +71,7 @@ Public Class bAuthorizationMast
             Dim odAuthorizationMast As New dAuthorizationMast
             Call odAuthorizationMast.DeletePreviousRejectionRecord(ProgId)
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetRejectionReasonMapping", gModuleName)
+            Throw LANVOVEXError(Ex, "GetRejectionReasonMapping", gModuleName)
         End Try
     End Sub
 

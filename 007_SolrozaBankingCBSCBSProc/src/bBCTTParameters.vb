@@ -172,7 +172,7 @@ Public Class bBCTTParameters
             End With
             objDB = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef UpdateMode As DataUpdateEnum) As Boolean
@@ -207,7 +207,7 @@ Public Class bBCTTParameters
             End If
             InsertUpdateRecord = Result
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             objDB = Nothing
         End Try
@@ -273,7 +273,7 @@ Public Class bBCTTParameters
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
     End Sub
 
@@ -289,7 +289,7 @@ Public Class bBCTTParameters
             rsData = objList.GetList(pBranchCode, pAcType)
             GetList = rsData
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             objList = Nothing
             rsData = Nothing
@@ -312,7 +312,7 @@ Public Class bBCTTParameters
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordNew", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordNew", gModuleName)
         Finally
             objDB = Nothing
         End Try
@@ -329,7 +329,7 @@ Public Class bBCTTParameters
             Result = objDBHelper.DeleteRecord(Auto_Renamed)
             DeleteRecord = Result
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteRecord", gModuleName)
+            Throw LANVOVEXError(ex, "DeleteRecord", gModuleName)
         Finally
             objDBHelper = Nothing
         End Try

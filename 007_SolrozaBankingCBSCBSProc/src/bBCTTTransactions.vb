@@ -204,7 +204,7 @@ Public Class bBCTTTransactions
             InsertUpdateRecord = dBCTTTransactions.InsertUpdateRecord(rsMain)
 
         Catch exc As Exception
-            Throw VSTLError(exc, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(exc, "InsertUpdateRecord", gModuleName)
         Finally
             dBCTTTransactions = Nothing
         End Try
@@ -220,7 +220,7 @@ Public Class bBCTTTransactions
             GetRecordsForDate = dBCTTTransactions.GetRecordsForDate(iBranchCode, sTrnDate, eTrnDate)
 
         Catch exc As Exception
-            Throw VSTLError(exc, "GetRecordsForDate", gModuleName)
+            Throw LANVOVEXError(exc, "GetRecordsForDate", gModuleName)
         Finally
             dBCTTTransactions = Nothing
         End Try

@@ -67,7 +67,7 @@ Public Class bBGReceiveCtrl
                 ContraGLAcno = IIf(IsDBNull(.Rows(0)("ContraGLAcno")), 0, .Rows(0)("ContraGLAcno"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -88,7 +88,7 @@ Public Class bBGReceiveCtrl
                 .Rows(0)("ContraGLAcno") = IIf(ContraGLAcno = 0, DBNull.Value, ContraGLAcno)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRS", g_modName)
+            Throw LANVOVEXError(ex, "FillRS", g_modName)
         End Try
     End Sub
 
@@ -107,7 +107,7 @@ Public Class bBGReceiveCtrl
             m_objBGReceiveCtrl = Nothing
             retdtb = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -142,7 +142,7 @@ Public Class bBGReceiveCtrl
             Return updated
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 End Class

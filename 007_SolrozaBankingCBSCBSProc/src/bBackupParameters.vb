@@ -236,7 +236,7 @@ Public Class bBackupParameters
         Catch ex As Exception
             ' Failures are rethrown wrapped with the method and module name, so a caller sees
             ' an exception rather than a False result.
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -267,7 +267,7 @@ Public Class bBackupParameters
             Return dParameters.InsertUpdateRecord(rsMain)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -384,7 +384,7 @@ Public Class bBackupParameters
         Catch ex As Exception
             ' Any failure in reading the row, getting the date or number, or adding an entry
             ' stops the save, because InsertUpdateRecord rethrows it before FillRs runs.
-            Throw VSTLError(ex, "RecordChanges", g_modName)
+            Throw LANVOVEXError(ex, "RecordChanges", g_modName)
         End Try
     End Sub
 End Class

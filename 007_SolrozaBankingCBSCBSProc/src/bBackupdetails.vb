@@ -112,7 +112,7 @@ Public Class bBackUpDetails
                 Status = IIf(IsDBNull(.Rows(0).Item("Status")), 0, .Rows(0).Item("Status"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -133,7 +133,7 @@ Public Class bBackUpDetails
                 .Rows(0).Item("Status") = IIf(Status = 0, System.DBNull.Value, Status)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -152,7 +152,7 @@ Public Class bBackUpDetails
                 GetRecord = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -182,7 +182,7 @@ Public Class bBackUpDetails
             oBackUpDetails = Nothing
             InsertUpdateRecord = blnChk
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -194,7 +194,7 @@ Public Class bBackUpDetails
             Dim oBackUpDetails As New dBackUpDetails
             IsBackuptaken = oBackUpDetails.IsBackuptaken(pBackUpdate, pBackUpType)
         Catch ex As Exception
-            Throw VSTLError(ex, "IsBackuptaken", gModuleName)
+            Throw LANVOVEXError(ex, "IsBackuptaken", gModuleName)
         End Try
     End Function
 End Class

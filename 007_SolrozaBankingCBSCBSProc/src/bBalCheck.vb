@@ -37,7 +37,7 @@ Public Class bBalCheck
             objBranchDayEnd = Nothing
             DaySeal = True
         Catch excep As Exception
-            Throw VSTLError(excep, "DaySeal", gModuleName)
+            Throw LANVOVEXError(excep, "DaySeal", gModuleName)
         End Try
     End Function
     Public Function DeleteBalCheckRecords(ByVal WorkingDate As Date) As Boolean
@@ -46,7 +46,7 @@ Public Class bBalCheck
             objBalCheck = New Solroza.Banking.CBS.CBSData.dBalCheck
             Return objBalCheck.DeleteBalCheckRecords(WorkingDate)
         Catch excep As Exception
-            Throw VSTLError(excep, "DeleteBalCheckRecords", gModuleName)
+            Throw LANVOVEXError(excep, "DeleteBalCheckRecords", gModuleName)
         End Try
     End Function
 
@@ -57,7 +57,7 @@ Public Class bBalCheck
             Return objBalCheck.GLPLMinMaxBalChecking()
 
         Catch excep As Exception
-            Throw VSTLError(excep, "GLPLMinMaxBalChecking", gModuleName)
+            Throw LANVOVEXError(excep, "GLPLMinMaxBalChecking", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -74,7 +74,7 @@ Public Class bBalCheck
             bResult = objBalCheck.CreateBalCheckRecordsForDeposit(WorkingDate)
             objBalCheck = Nothing
         Catch excep As Exception
-            Throw VSTLError(excep, "CreateBalCheckRecords", gModuleName)
+            Throw LANVOVEXError(excep, "CreateBalCheckRecords", gModuleName)
         End Try
     End Function
     Public Function GetBalCheckRS(ByVal WorkingDate As Date) As DataTable
@@ -84,7 +84,7 @@ Public Class bBalCheck
             GetBalCheckRS = objBalCheck.GetBalanceCheckRecords(WorkingDate)
             objBalCheck = Nothing
         Catch excep As Exception
-            Throw VSTLError(excep, "GetBalCheckRS", gModuleName)
+            Throw LANVOVEXError(excep, "GetBalCheckRS", gModuleName)
         End Try
     End Function
 
@@ -169,7 +169,7 @@ Public Class bBalCheck
 
             UpdateBalance = True
         Catch excep As Exception
-            Throw VSTLError(excep, "UpdateBalance", gModuleName)
+            Throw LANVOVEXError(excep, "UpdateBalance", gModuleName)
         Finally
             ' All per-account objects are cleared, so no state carries over to the next account in
             ' the day-end loop.

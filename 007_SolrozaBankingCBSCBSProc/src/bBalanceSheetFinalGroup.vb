@@ -5,7 +5,7 @@ Imports Solroza.Banking.CBS.Enums.EnumClass
 
 ''' <summary>
 ''' Business object for one final group under a sub-group and group. It follows the same pattern as
-''' the sub-group class: properties mirror row 0 of rsMain, and errors are wrapped by VSTLError and
+''' the sub-group class: properties mirror row 0 of rsMain, and errors are wrapped by LANVOVEXError and
 ''' rethrown.
 ''' </summary>
 Public Class bBalanceSheetFinalGroup
@@ -113,7 +113,7 @@ Public Class bBalanceSheetFinalGroup
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -135,7 +135,7 @@ Public Class bBalanceSheetFinalGroup
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 #End Region
@@ -156,7 +156,7 @@ Public Class bBalanceSheetFinalGroup
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             ds = Nothing
         End Try
@@ -176,7 +176,7 @@ Public Class bBalanceSheetFinalGroup
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByAuto", gModuleName)
         Finally
             ds = Nothing
         End Try
@@ -212,7 +212,7 @@ Public Class bBalanceSheetFinalGroup
             End If
             Return bStatus
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             ds = Nothing
         End Try
@@ -232,7 +232,7 @@ Public Class bBalanceSheetFinalGroup
             End If
             Return bStatus
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             ds = Nothing
         End Try
@@ -248,7 +248,7 @@ Public Class bBalanceSheetFinalGroup
             ds = New dBalanceSheetFinalGroup
             Return ds.GetList(pGroupId, pMainGroup)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             ds = Nothing
         End Try
@@ -260,7 +260,7 @@ Public Class bBalanceSheetFinalGroup
             ds = New dBalanceSheetFinalGroup
             Return ds.GetNextCode(pGroupId)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextCode", gModuleName)
+            Throw LANVOVEXError(ex, "GetNextCode", gModuleName)
         Finally
             ds = Nothing
         End Try
@@ -276,7 +276,7 @@ Public Class bBalanceSheetFinalGroup
             RemoveAllIndex = ds.RemoveAllIndex(pSubgroupCode)
             ds = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveAllIndex", gModuleName)
+            Throw LANVOVEXError(ex, "RemoveAllIndex", gModuleName)
         Finally
             ds = Nothing
         End Try
@@ -293,7 +293,7 @@ Public Class bBalanceSheetFinalGroup
             RemoveRecord = ds.RemoveRecord(pFinalGroupCode, pSubgroupCode)
             ds = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveRecord", gModuleName)
+            Throw LANVOVEXError(ex, "RemoveRecord", gModuleName)
         Finally
             ds = Nothing
         End Try

@@ -117,7 +117,7 @@ Public Class bBalanceSheetGroupMst
                 IndexID = IIf(IsDBNull(.Rows(0).Item("IndexID")), 0, .Rows(0).Item("IndexID"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -135,7 +135,7 @@ Public Class bBalanceSheetGroupMst
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
 
         End Try
     End Sub
@@ -166,7 +166,7 @@ Public Class bBalanceSheetGroupMst
             End If
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
 
         Finally
             objDBalanceSheetGroupMst = Nothing
@@ -239,7 +239,7 @@ Public Class bBalanceSheetGroupMst
             Return blnResult
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             objDBalanceSheetGroupMst = Nothing
         End Try
@@ -274,7 +274,7 @@ Public Class bBalanceSheetGroupMst
             Return blnResult
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             objDBalanceSheetGroupMst = Nothing
         End Try
@@ -304,7 +304,7 @@ Public Class bBalanceSheetGroupMst
             GetList = objDBalanceSheetGroupMst.GetList(enBSType)
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             objDBalanceSheetGroupMst = Nothing
         End Try
@@ -328,7 +328,7 @@ Public Class bBalanceSheetGroupMst
             GetNextCode = objDBalanceSheetGroupMst.GetNextCode
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetNextCode", gModuleName)
+            Throw LANVOVEXError(ex, "GetNextCode", gModuleName)
         Finally
             objDBalanceSheetGroupMst = Nothing
         End Try
@@ -350,7 +350,7 @@ Public Class bBalanceSheetGroupMst
             objDBalanceSheetGroupMst = Nothing
         Catch ex As Exception
 
-            Throw VSTLError(ex, "DeleteGroup", gModuleName)
+            Throw LANVOVEXError(ex, "DeleteGroup", gModuleName)
         Finally
             objDBalanceSheetGroupMst = Nothing
         End Try
@@ -371,7 +371,7 @@ Public Class bBalanceSheetGroupMst
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "RemoveAllIndex", gModuleName)
+            Throw LANVOVEXError(ex, "RemoveAllIndex", gModuleName)
         Finally
             objDBalanceSheetGroupMst = Nothing
         End Try
@@ -439,7 +439,7 @@ Public Class bBalanceSheetGroupMst
 
             Next
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
 
 

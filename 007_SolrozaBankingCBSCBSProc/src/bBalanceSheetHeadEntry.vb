@@ -73,7 +73,7 @@ Public Class bBalanceSheetHeadEntry
                 IndexID = IIf(IsDBNull(.Rows(0).Item("IndexID")), 0, .Rows(0).Item("IndexID"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -91,7 +91,7 @@ Public Class bBalanceSheetHeadEntry
                 .Rows(0).Item("IndexID") = IIf(IndexID = 0, DBNull.Value, IndexID)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -107,7 +107,7 @@ Public Class bBalanceSheetHeadEntry
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             dData = Nothing
         End Try
@@ -139,7 +139,7 @@ Public Class bBalanceSheetHeadEntry
             If InsertUpdateRecord = True Then
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             dData = Nothing
         End Try
@@ -158,7 +158,7 @@ Public Class bBalanceSheetHeadEntry
             If InsertUpdateRecord = True Then
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             dData = Nothing
         End Try
@@ -171,7 +171,7 @@ Public Class bBalanceSheetHeadEntry
             dData = New dBalanceSheetHeadEntry
             GetList = dData.GetList(enBSType)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             dData = Nothing
         End Try
@@ -187,7 +187,7 @@ Public Class bBalanceSheetHeadEntry
             dData = New dBalanceSheetHeadEntry
             GetListFromTo = dData.GetListFromTo(sEnBSType, eEnBSType)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             dData = Nothing
         End Try
@@ -203,7 +203,7 @@ Public Class bBalanceSheetHeadEntry
             dData = New dBalanceSheetHeadEntry
             Return dData.GetNextCode()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextCode", gModuleName)
+            Throw LANVOVEXError(ex, "GetNextCode", gModuleName)
         Finally
             dData = Nothing
         End Try
@@ -219,7 +219,7 @@ Public Class bBalanceSheetHeadEntry
             DeleteGroup = dData.DeleteGroup(pGroupCode)
             dData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteGroup", gModuleName)
+            Throw LANVOVEXError(ex, "DeleteGroup", gModuleName)
         Finally
             dData = Nothing
         End Try
@@ -236,7 +236,7 @@ Public Class bBalanceSheetHeadEntry
             RemoveAllIndex = dData.RemoveAllIndex(pGroupCode)
             dData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveAllIndex", gModuleName)
+            Throw LANVOVEXError(ex, "RemoveAllIndex", gModuleName)
         Finally
             dData = Nothing
         End Try

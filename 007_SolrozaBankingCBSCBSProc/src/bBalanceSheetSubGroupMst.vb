@@ -105,7 +105,7 @@ Public Class bBalanceSheetSubGroupMst
             End With
 
         Catch excep As Exception
-            Throw VSTLError(excep, "FillProperties", gModuleName)
+            Throw LANVOVEXError(excep, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -124,7 +124,7 @@ Public Class bBalanceSheetSubGroupMst
                 .Rows(0)("Compressed") = IIf(Compressed = 0, System.DBNull.Value, Compressed)
             End With
         Catch excep As Exception
-            Throw VSTLError(excep, "FillRs", gModuleName)
+            Throw LANVOVEXError(excep, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -143,7 +143,7 @@ Public Class bBalanceSheetSubGroupMst
                 Return True
             End If
         Catch excep As Exception
-            Throw VSTLError(excep, "GetRecord", gModuleName)
+            Throw LANVOVEXError(excep, "GetRecord", gModuleName)
         Finally
             obj = Nothing
         End Try
@@ -169,7 +169,7 @@ Public Class bBalanceSheetSubGroupMst
                 Return True
             End If
         Catch excep As Exception
-            Throw VSTLError(excep, "GetRecordByAuto", gModuleName)
+            Throw LANVOVEXError(excep, "GetRecordByAuto", gModuleName)
         Finally
             obj = Nothing
             objGrpMst = Nothing
@@ -218,7 +218,7 @@ Public Class bBalanceSheetSubGroupMst
             If InsertUpdateRecord Then
             End If
         Catch excep As Exception
-            Throw VSTLError(excep, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(excep, "InsertUpdateRecord", gModuleName)
         Finally
             obj = Nothing
         End Try
@@ -237,7 +237,7 @@ Public Class bBalanceSheetSubGroupMst
             If InsertUpdateRecord Then
             End If
         Catch excep As Exception
-            Throw VSTLError(excep, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(excep, "InsertUpdateRecord", gModuleName)
         Finally
             obj = Nothing
         End Try
@@ -249,7 +249,7 @@ Public Class bBalanceSheetSubGroupMst
             obj = New Solroza.Banking.CBS.CBSData.dBalanceSheetSubGroupMst
             GetList = obj.GetList(pGroupId)
         Catch excep As Exception
-            Throw VSTLError(excep, "GetList", gModuleName)
+            Throw LANVOVEXError(excep, "GetList", gModuleName)
         Finally
             obj = Nothing
         End Try
@@ -261,7 +261,7 @@ Public Class bBalanceSheetSubGroupMst
             obj = New Solroza.Banking.CBS.CBSData.dBalanceSheetSubGroupMst
             GetNextCode = obj.GetNextCode(pGroupId)
         Catch excep As Exception
-            Throw VSTLError(excep, "GetNextCode", gModuleName)
+            Throw LANVOVEXError(excep, "GetNextCode", gModuleName)
         Finally
             obj = Nothing
         End Try
@@ -274,7 +274,7 @@ Public Class bBalanceSheetSubGroupMst
             RemoveAllIndex = obj.RemoveAllIndex(pSubgroupCode)
             obj = Nothing
         Catch excep As Exception
-            Throw VSTLError(excep, "RemoveAllIndex", gModuleName)
+            Throw LANVOVEXError(excep, "RemoveAllIndex", gModuleName)
         Finally
             obj = Nothing
         End Try
@@ -330,7 +330,7 @@ Public Class bBalanceSheetSubGroupMst
                 End If
             Next
         Catch excep As Exception
-            Throw VSTLError(excep, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(excep, "RecordChanges", gModuleName)
         End Try
     End Sub
 End Class

@@ -5,7 +5,7 @@ Imports Solroza.Banking.CBS.Enums.EnumClass
 
 ''' <summary>
 ''' Business object for one balance-sheet sub-group. Values move between the properties and row 0 of
-''' rsMain, and the data layer saves them. Every failure is wrapped by VSTLError with the method and
+''' rsMain, and the data layer saves them. Every failure is wrapped by LANVOVEXError with the method and
 ''' module name and then rethrown.
 ''' </summary>
 Public Class bBalanceSheetSubGrpEntry
@@ -146,7 +146,7 @@ Public Class bBalanceSheetSubGrpEntry
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -174,7 +174,7 @@ Public Class bBalanceSheetSubGrpEntry
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 #End Region
@@ -191,7 +191,7 @@ Public Class bBalanceSheetSubGrpEntry
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             ds = Nothing
         End Try
@@ -218,7 +218,7 @@ Public Class bBalanceSheetSubGrpEntry
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByAuto", gModuleName)
         Finally
             ds = Nothing
             odData = Nothing
@@ -254,7 +254,7 @@ Public Class bBalanceSheetSubGrpEntry
             End If
             Return bStatus
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             ds = Nothing
         End Try
@@ -274,7 +274,7 @@ Public Class bBalanceSheetSubGrpEntry
             End If
             Return bStatus
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             ds = Nothing
         End Try
@@ -286,7 +286,7 @@ Public Class bBalanceSheetSubGrpEntry
             ds = New dBalanceSheetSubGrpEntry
             Return ds.GetList(pGroupId)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             ds = Nothing
         End Try
@@ -302,7 +302,7 @@ Public Class bBalanceSheetSubGrpEntry
             ds = New dBalanceSheetSubGrpEntry
             Return ds.GetListFromTo(sPGroupId, ePGroupId, bytBalancesheetTypeFrom, bytBalancesheetTypeTo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             ds = Nothing
         End Try
@@ -318,7 +318,7 @@ Public Class bBalanceSheetSubGrpEntry
             ds = New dBalanceSheetSubGrpEntry
             Return ds.GetNextCode(pGroupId)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextCode", gModuleName)
+            Throw LANVOVEXError(ex, "GetNextCode", gModuleName)
         Finally
             ds = Nothing
         End Try
@@ -334,7 +334,7 @@ Public Class bBalanceSheetSubGrpEntry
             RemoveAllIndex = ds.RemoveAllIndex(pSubgroupCode)
             ds = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveAllIndex", gModuleName)
+            Throw LANVOVEXError(ex, "RemoveAllIndex", gModuleName)
         Finally
             ds = Nothing
         End Try

@@ -115,7 +115,7 @@ Public Class bBalances
                 BranchCode = IIf(IsDBNull(.Rows(0).Item("BranchCode")), 0, .Rows(0).Item("BranchCode"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     Private Sub FillRs()
@@ -132,7 +132,7 @@ Public Class bBalances
                 .Rows(0).Item("BranchCode") = BranchCode
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
 
         End Try
     End Sub
@@ -163,7 +163,7 @@ Public Class bBalances
             objDBalances = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -192,14 +192,14 @@ Public Class bBalances
             End If
 
             ' In edit mode row 0 must already exist from GetRecord. If it does not, Rows(0) throws
-            ' and the error is rethrown through VSTLError.
+            ' and the error is rethrown through LANVOVEXError.
             Call FillRs()
             blnResult = objDBalances.InsertUpdateRecord(rsMain)
             objDBalances = Nothing
             Return blnResult
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -230,7 +230,7 @@ Public Class bBalances
             rsTemp = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOpeningBalForSpecificDates", gModuleName)
+            Throw LANVOVEXError(ex, "GetOpeningBalForSpecificDates", gModuleName)
 
         End Try
     End Function
@@ -242,7 +242,7 @@ Public Class bBalances
 
             GetMinBalForAcNoPeriod = objDBalances.GetMinBalForAcNoPeriod(pdblAcNo, pStartDate, pEndDate, mIsForOpeningBalance)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMinBalForAcNoPeriod", gModuleName)
+            Throw LANVOVEXError(ex, "GetMinBalForAcNoPeriod", gModuleName)
         End Try
 
     End Function
@@ -255,7 +255,7 @@ Public Class bBalances
             GetOpBalOnDate = objDBalances.GetOpBalOnDate(pAcNo, pAsOn, basGen.UsedFor.Report)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOpBalOnDate", gModuleName)
+            Throw LANVOVEXError(ex, "GetOpBalOnDate", gModuleName)
         End Try
     End Function
 
@@ -267,7 +267,7 @@ Public Class bBalances
             GetRDInterestAsOnDate = objDBalances.GetRDInterestAsOnDate(pAcNo, pAsOn, basGen.UsedFor.Report)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRDInterestAsOnDate", gModuleName)
+            Throw LANVOVEXError(ex, "GetRDInterestAsOnDate", gModuleName)
         End Try
 
     End Function

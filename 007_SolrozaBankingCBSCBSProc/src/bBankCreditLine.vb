@@ -550,7 +550,7 @@ Public Class bBankCreditLine
                 ' Every column of row 0 is read. A null number becomes 0, a null string
                 ' becomes "" and a null date stays DBNull.Value. With Option Strict Off the
                 ' Object from IIf is narrowed to the field's type at run time, so a stored
-                ' value outside Short range throws here and is rethrown through VSTLError. IIf
+                ' value outside Short range throws here and is rethrown through LANVOVEXError. IIf
                 ' evaluates both branches, which is harmless because reading a null cell does
                 ' not throw. rsMain must hold at least one row.
                 mvarAuto = IIf(IsDBNull(.Rows(0).Item("Auto")) = True, 0, .Rows(0).Item("Auto"))
@@ -598,7 +598,7 @@ Public Class bBankCreditLine
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -665,7 +665,7 @@ Public Class bBankCreditLine
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -689,7 +689,7 @@ Public Class bBankCreditLine
             End If
             objDb = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -787,7 +787,7 @@ Public Class bBankCreditLine
             End If
             Return boSuccess
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
 
     End Function
@@ -799,7 +799,7 @@ Public Class bBankCreditLine
             objDb = New dBankCreditLine()
             GetUnAuthorisedList = objDb.GetUnAuthorisedList(pAuthoId)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedList", gModuleName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedList", gModuleName)
         End Try
     End Function
 
@@ -862,7 +862,7 @@ Public Class bBankCreditLine
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PassRejectCreditLine", gModuleName)
+            Throw LANVOVEXError(ex, "PassRejectCreditLine", gModuleName)
         End Try
     End Function
 
@@ -872,7 +872,7 @@ Public Class bBankCreditLine
             objDb = New dBankCreditLine()
             GetQueryForReport = objDb.GetQueryForReport()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetQueryForReport", gModuleName)
+            Throw LANVOVEXError(ex, "GetQueryForReport", gModuleName)
         End Try
     End Function
 
@@ -897,7 +897,7 @@ Public Class bBankCreditLine
             objDb = New dBankCreditLine()
             RsBankCreditLine = objDb.RsBankCreditLineForReport(Stdate, Endate, CatIndx, StScheme, EnScheme, StPurpose, EnPurpose, StIndustry, EnIndustry)
         Catch ex As Exception
-            Throw VSTLError(ex, "RsBankCreditLine", gModuleName)
+            Throw LANVOVEXError(ex, "RsBankCreditLine", gModuleName)
         End Try
     End Function
 
@@ -908,7 +908,7 @@ Public Class bBankCreditLine
             objDb = New dBankCreditLine()
             GetPurposeList = objDb.GetPurposeList(intBankCrLineNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPurposeList", gModuleName)
+            Throw LANVOVEXError(ex, "GetPurposeList", gModuleName)
         End Try
     End Function
 
@@ -919,7 +919,7 @@ Public Class bBankCreditLine
             objDb = New dBankCreditLine()
             GetSchemeList = objDb.GetSchemeList(intBankCrLineNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSchemeList", gModuleName)
+            Throw LANVOVEXError(ex, "GetSchemeList", gModuleName)
         End Try
     End Function
 
@@ -930,7 +930,7 @@ Public Class bBankCreditLine
             objDb = New dBankCreditLine()
             GetIndustryList = objDb.GetIndustryList(intBankCrLineNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetIndustryList", gModuleName)
+            Throw LANVOVEXError(ex, "GetIndustryList", gModuleName)
         End Try
     End Function
 
@@ -1187,7 +1187,7 @@ Public Class bBankCreditLine
             Return RecordChanges
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         Finally
             mybChangeHistory = Nothing
             myRunningNumbers = Nothing
@@ -1236,7 +1236,7 @@ Public Class bBankCreditLine
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateBankCreditLineOldValuesByRejection", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateBankCreditLineOldValuesByRejection", gModuleName)
         End Try
 
     End Function
@@ -1255,7 +1255,7 @@ Public Class bBankCreditLine
             tableCode = mybChangeHistory.GetTableCode("BankCreditLine")
             Return mybChangeHistory.GetCorrectedListByTableCode(pBranchId, tableCode, pCrLineNo, pCrLineNo, Nothing)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBankCrLineCorrectedListForAutho", gModuleName)
+            Throw LANVOVEXError(ex, "GetBankCrLineCorrectedListForAutho", gModuleName)
         End Try
     End Function
 
@@ -1265,7 +1265,7 @@ Public Class bBankCreditLine
             objDb = New dBankCreditLine()
             Return objDb.GetCrLineNosForModify()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCrLineNosForModify", gModuleName)
+            Throw LANVOVEXError(ex, "GetCrLineNosForModify", gModuleName)
         End Try
     End Function
 

@@ -140,7 +140,7 @@ Public Class bBankMaster
 			
 		Catch ex As Exception
 			
-			Throw VSTLError(ex, "FillProperties", gModuleName)
+			Throw LANVOVEXError(ex, "FillProperties", gModuleName)
 		End Try
 	End Sub
 	
@@ -164,7 +164,7 @@ Public Class bBankMaster
 			
 		Catch ex As Exception
 			
-			Throw VSTLError(ex, "FillRs", gModuleName)
+			Throw LANVOVEXError(ex, "FillRs", gModuleName)
 		End Try
 	End Sub
 	
@@ -191,7 +191,7 @@ Public Class bBankMaster
 			
 		Catch ex As Exception
 			
-			Throw VSTLError(ex, "GetRecord", gModuleName)
+			Throw LANVOVEXError(ex, "GetRecord", gModuleName)
 		End Try
 	End Function
 	
@@ -236,7 +236,7 @@ Public Class bBankMaster
 			
 		Catch ex As Exception
 			
-			Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+			Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 		End Try
 	End Function
 	
@@ -252,7 +252,7 @@ Public Class bBankMaster
 			
 		Catch ex As Exception
 			
-			Throw VSTLError(ex, "GetList", gModuleName)
+			Throw LANVOVEXError(ex, "GetList", gModuleName)
 		End Try
 	End Function
 	
@@ -265,7 +265,7 @@ Public Class bBankMaster
 			
 		Catch ex As Exception
 			
-			Throw VSTLError(ex, "GetListForBills", gModuleName)
+			Throw LANVOVEXError(ex, "GetListForBills", gModuleName)
 		End Try
 	End Function
 	
@@ -283,7 +283,7 @@ Public Class bBankMaster
 			End If
 			IsValid = True
 		Catch ex As Exception
-			Throw VSTLError(ex, "IsValid", gModuleName)
+			Throw LANVOVEXError(ex, "IsValid", gModuleName)
 		End Try
 	End Function
 	
@@ -314,7 +314,7 @@ Public Class bBankMaster
 		Try
 			GetCorrectionBatchID = bRunNos.NextNumber(EnumClass.RunningNumbersEnum.BatchNumberCorrection)
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetCorrectionBatchId", gModuleName)
+			Throw LANVOVEXError(ex, "GetCorrectionBatchId", gModuleName)
 		End Try
 	End Function
 	
@@ -407,7 +407,7 @@ Public Class bBankMaster
 			
 		Catch ex As Exception
 			
-			Throw VSTLError(ex, "RecordChanges", gModuleName)
+			Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
 		End Try
 	End Sub
 End Class

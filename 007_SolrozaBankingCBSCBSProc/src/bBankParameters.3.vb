@@ -170,7 +170,7 @@ Partial Public Class bBankParameters
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, c_ProcName, g_modName)
+            Throw LANVOVEXError(ex, c_ProcName, g_modName)
         Finally
             objData = Nothing
         End Try
@@ -193,7 +193,7 @@ Partial Public Class bBankParameters
             If InsertUpdateRecord Then
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, c_ProcName, g_modName)
+            Throw LANVOVEXError(ex, c_ProcName, g_modName)
         End Try
     End Function
     ''' <summary>
@@ -226,7 +226,7 @@ Partial Public Class bBankParameters
                 GetChequeBookPagesList = sbString.ToString().Trim("|"c)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, c_ProcName, g_modName)
+            Throw LANVOVEXError(ex, c_ProcName, g_modName)
         Finally
             sbString.Length = 0
             sbString = Nothing
@@ -242,7 +242,7 @@ Partial Public Class bBankParameters
             ' this object's properties. They reflect what is stored, not unsaved edits.
             GetBankNature = objData.GetBankNature
         Catch ex As Exception
-            Throw VSTLError(ex, c_ProcName, g_modName)
+            Throw LANVOVEXError(ex, c_ProcName, g_modName)
         Finally
             objData = Nothing
         End Try
@@ -255,7 +255,7 @@ Partial Public Class bBankParameters
             objData = New dBankParameters()
             If (objData.CustomerCreditLineYesNo) Then CustomerCreditLineYesNo = True Else CustomerCreditLineYesNo = False
         Catch ex As Exception
-            Throw VSTLError(ex, c_ProcName, "bBankParameters")
+            Throw LANVOVEXError(ex, c_ProcName, "bBankParameters")
         Finally
             objData = Nothing
         End Try
@@ -268,7 +268,7 @@ Partial Public Class bBankParameters
             objData = New dBankParameters()
             OnlineVoucherPrintAllow = objData.OnlineVoucherPrintAllow
         Catch ex As Exception
-            Throw VSTLError(ex, c_ProcName, "bBankParameters")
+            Throw LANVOVEXError(ex, c_ProcName, "bBankParameters")
         Finally
             objData = Nothing
         End Try
@@ -282,7 +282,7 @@ Partial Public Class bBankParameters
             objData = New dBankParameters()
             Return objData.IsReportingServerEnable
         Catch ex As Exception
-            Throw VSTLError(ex, c_ProcName, "bBankParameters")
+            Throw LANVOVEXError(ex, c_ProcName, "bBankParameters")
         End Try
     End Function
     Public Function IsMobileServerEnable() As Boolean
@@ -293,7 +293,7 @@ Partial Public Class bBankParameters
             objData = New dBankParameters()
             blnIsMobServerEnable = objData.IsMobileServerEnable()
         Catch ex As Exception
-            Throw VSTLError(ex, c_ProcName, "bBankParameters")
+            Throw LANVOVEXError(ex, c_ProcName, "bBankParameters")
         End Try
         Return blnIsMobServerEnable
     End Function
@@ -305,7 +305,7 @@ Partial Public Class bBankParameters
             objData = New dBankParameters()
             blnRes = objData.AllowInCompleteTransferBatch()
         Catch ex As Exception
-            Throw VSTLError(ex, c_ProcName, "bBankParameters")
+            Throw LANVOVEXError(ex, c_ProcName, "bBankParameters")
         End Try
         Return blnRes
     End Function
@@ -317,7 +317,7 @@ Partial Public Class bBankParameters
             objData = New dBankParameters()
             Return objData.GetNotDispIntProVch()
         Catch ex As Exception
-            Throw VSTLError(ex, c_ProcName, "bBankParameters")
+            Throw LANVOVEXError(ex, c_ProcName, "bBankParameters")
         End Try
     End Function
 
@@ -347,7 +347,7 @@ Partial Public Class bBankParameters
             blnRes = objData.ReverseDeletedChequeBookToStock()
 
         Catch ex As Exception
-            Throw VSTLError(ex, c_ProcName, "bBankParameters")
+            Throw LANVOVEXError(ex, c_ProcName, "bBankParameters")
         End Try
         Return blnRes
     End Function
@@ -358,7 +358,7 @@ Partial Public Class bBankParameters
         Try
             blnFlag = (objData.CheckBalanceForPendingCharges())
         Catch ex As Exception
-            Throw VSTLError(ex, c_ProcName, "bBankParameters")
+            Throw LANVOVEXError(ex, c_ProcName, "bBankParameters")
         Finally
             objData = Nothing
         End Try

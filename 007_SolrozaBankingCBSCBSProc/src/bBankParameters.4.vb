@@ -14,7 +14,7 @@ Partial Public Class bBankParameters
     ''' </summary>
     Private Sub RecordChanges()
 
-        ' THISPROC is passed to VSTLError so that a failure is reported under this method's
+        ' THISPROC is passed to LANVOVEXError so that a failure is reported under this method's
         ' name.
         Const THISPROC As String = "RecordChanges"
         Try
@@ -2999,11 +2999,11 @@ Partial Public Class bBankParameters
 
 
         Catch ex As Exception
-            ' Any failure inside the Try is handed to VSTLError together with THISPROC and
+            ' Any failure inside the Try is handed to LANVOVEXError together with THISPROC and
             ' g_modName, and whatever it returns is thrown. That covers a missing column, a
             ' value that does not fit its variable, or an exception from AddChanges. Rows
             ' already passed to AddChanges before a failure are not taken back by this method.
-            Throw VSTLError(ex, THISPROC, g_modName)
+            Throw LANVOVEXError(ex, THISPROC, g_modName)
         End Try
 
 

@@ -34,7 +34,7 @@ Partial Public Class bBankParameters
 		Catch ex As Exception
 			' strMethod and g_modName go into the wrapped error to show where it came from; keep
 			' each strMethod equal to its method name.
-			Throw VSTLError(ex, strMethod, g_modName)
+			Throw LANVOVEXError(ex, strMethod, g_modName)
 		End Try
 	End Function
 
@@ -52,7 +52,7 @@ Partial Public Class bBankParameters
 
             GetTreasuryDayEndApplicable = oBankParameters.GetTreasuryDayEndApplicable
         Catch ex As Exception
-            Throw VSTLError(ex, strMethod, g_modName)
+            Throw LANVOVEXError(ex, strMethod, g_modName)
         End Try
 	End Function
 	 
@@ -71,7 +71,7 @@ Partial Public Class bBankParameters
 
             SetTreasurySystemLock = oBankParameters.SetTreasurySystemLock
         Catch ex As Exception
-			Throw VSTLError(ex, strMethod, g_modName)
+			Throw LANVOVEXError(ex, strMethod, g_modName)
 		End Try
 	End Function
 	 
@@ -90,7 +90,7 @@ Partial Public Class bBankParameters
 
             CheckTreasuryDayEnd = oBankParameters.CheckTreasuryDayEnd
         Catch ex As Exception
-			Throw VSTLError(ex, strMethod, g_modName)
+			Throw LANVOVEXError(ex, strMethod, g_modName)
 		End Try
 	End Function
 	 
@@ -109,7 +109,7 @@ Partial Public Class bBankParameters
 
             GetForexDayEndApplicable = oBankParameters.GetForexDayEndApplicable
         Catch ex As Exception
-			Throw VSTLError(ex, strMethod, g_modName)
+			Throw LANVOVEXError(ex, strMethod, g_modName)
 		End Try
 	End Function
 	 
@@ -126,7 +126,7 @@ Partial Public Class bBankParameters
 
             SetForexSystemLock = oBankParameters.SetForexSystemLock
         Catch ex As Exception
-			Throw VSTLError(ex, strMethod, g_modName)
+			Throw LANVOVEXError(ex, strMethod, g_modName)
 		End Try
 	End Function
 	 
@@ -144,7 +144,7 @@ Partial Public Class bBankParameters
 
             CheckForexDayEnd = oBankParameters.CheckForexDayEnd
         Catch ex As Exception
-			Throw VSTLError(ex, strMethod, g_modName)
+			Throw LANVOVEXError(ex, strMethod, g_modName)
 		End Try
 	End Function
 	 
@@ -167,7 +167,7 @@ Partial Public Class bBankParameters
             ' the caller passes reaches the data layer unchanged.
             ProcessForexDayBegin = oBankParameters.ProcessForexDayBegin(pWorkingDate, pForexTreasury)
         Catch ex As Exception
-			Throw VSTLError(ex, strMethod, g_modName)
+			Throw LANVOVEXError(ex, strMethod, g_modName)
 		End Try
 	End Function
 	 
@@ -188,7 +188,7 @@ Partial Public Class bBankParameters
 
             GetCamsDayEndApplicable = oBankParameters.GetCamsDayEndApplicable
         Catch ex As Exception
-			Throw VSTLError(ex, strMethod, g_modName)
+			Throw LANVOVEXError(ex, strMethod, g_modName)
 		End Try
 	End Function
 	 
@@ -209,7 +209,7 @@ Partial Public Class bBankParameters
             ' work fails.
             SetCamsSystemLock = oBankParameters.SetCamsSystemLock
         Catch ex As Exception
-			Throw VSTLError(ex, strMethod, g_modName)
+			Throw LANVOVEXError(ex, strMethod, g_modName)
 		End Try
 	End Function
 	 
@@ -226,7 +226,7 @@ Partial Public Class bBankParameters
 			
             ReleaseCamsSystemLock = oBankParameters.ReleaseCamsSystemLock
         Catch ex As Exception
-			Throw VSTLError(ex, strMethod, g_modName)
+			Throw LANVOVEXError(ex, strMethod, g_modName)
 		End Try
 	End Function
 	 
@@ -243,7 +243,7 @@ Partial Public Class bBankParameters
 			
             CheckCamsDayEnd = oBankParameters.CheckCamsDayEnd
         Catch ex As Exception
-			Throw VSTLError(ex, strMethod, g_modName)
+			Throw LANVOVEXError(ex, strMethod, g_modName)
 		End Try
 	End Function
 
@@ -258,7 +258,7 @@ Partial Public Class bBankParameters
 
             GetInsuranceDayEndApplicable = oBankParameters.GetInsuranceDayEndApplicable
         Catch ex As Exception
-            Throw VSTLError(ex, strMethod, g_modName)
+            Throw LANVOVEXError(ex, strMethod, g_modName)
         End Try
     End Function
 
@@ -276,7 +276,7 @@ Partial Public Class bBankParameters
             ' failure.
             SetInsuranceSystemLock = oBankParameters.SetInsuranceSystemLock
         Catch ex As Exception
-            Throw VSTLError(ex, strMethod, g_modName)
+            Throw LANVOVEXError(ex, strMethod, g_modName)
         End Try
     End Function
 
@@ -291,7 +291,7 @@ Partial Public Class bBankParameters
 
             ReleaseInsuranceSystemLock = oBankParameters.ReleaseInsuranceSystemLock
         Catch ex As Exception
-            Throw VSTLError(ex, strMethod, g_modName)
+            Throw LANVOVEXError(ex, strMethod, g_modName)
         End Try
     End Function
 
@@ -307,7 +307,7 @@ Partial Public Class bBankParameters
 
             CheckInsuranceDayEnd = oBankParameters.CheckInsuranceDayEnd
         Catch ex As Exception
-            Throw VSTLError(ex, strMethod, g_modName)
+            Throw LANVOVEXError(ex, strMethod, g_modName)
         End Try
     End Function
 
@@ -332,7 +332,7 @@ Partial Public Class bBankParameters
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, strMethod, g_modName)
+            Throw LANVOVEXError(ex, strMethod, g_modName)
         Finally
             ' Runs after either Return and after the throw; clearing the locals does not change
             ' the value already returned.
@@ -352,7 +352,7 @@ Partial Public Class bBankParameters
         Try
             GetOffLineMode = oBankParameters.GetOffLineMode
         Catch ex As Exception
-            Throw VSTLError(ex, strMethod, g_modName)
+            Throw LANVOVEXError(ex, strMethod, g_modName)
         Finally
         End Try
     End Function
@@ -366,7 +366,7 @@ Partial Public Class bBankParameters
             Dim oBankParameters As New dBankParameters
             CheckChangeRiskCategory = oBankParameters.CheckChangeRiskCategory
         Catch ex As Exception
-            Throw VSTLError(ex, strMethod, g_modName)
+            Throw LANVOVEXError(ex, strMethod, g_modName)
         End Try
     End Function
 

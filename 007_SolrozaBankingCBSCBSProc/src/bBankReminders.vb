@@ -282,7 +282,7 @@ Public Class bBankReminders
             End If
             db = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -321,7 +321,7 @@ Public Class bBankReminders
 
             InsertUpdateRecord = retval
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -368,7 +368,7 @@ Public Class bBankReminders
             rsTemp = Nothing
             GetListToDisplay = strString
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToDisplay", g_modName)
+            Throw LANVOVEXError(ex, "GetListToDisplay", g_modName)
         End Try
     End Function
 
@@ -438,7 +438,7 @@ Public Class bBankReminders
 
             GenerateReminders = blnretval
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateReminders", g_modName)
+            Throw LANVOVEXError(ex, "GenerateReminders", g_modName)
         Finally
             lDbparams = Nothing
         End Try
@@ -450,7 +450,7 @@ Public Class bBankReminders
             db = New dBankReminders
             GetListForRemove = db.GetListForRemove(pOpr, pWorkingdate)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForRemove", g_modName)
+            Throw LANVOVEXError(ex, "GetListForRemove", g_modName)
         Finally
             db = Nothing
         End Try
@@ -463,7 +463,7 @@ Public Class bBankReminders
             ' The batch id list is passed to the data layer unchanged.
             Return db.RemoveReminders(pBatchidList, pRemoveOpr, pRemoveDate, pRemoveNode, pRemoveIP)
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveReminders", g_modName)
+            Throw LANVOVEXError(ex, "RemoveReminders", g_modName)
         Finally
             db = Nothing
         End Try
@@ -479,7 +479,7 @@ Public Class bBankReminders
             db = New dBankReminders
             CheckEmployeeAlertActive = db.CheckEmployeeAlertActive(pCustNo, pEmpId, pUserId)
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckEmployeeAlertActive", g_modName)
+            Throw LANVOVEXError(ex, "CheckEmployeeAlertActive", g_modName)
         Finally
             db = Nothing
         End Try

@@ -191,7 +191,7 @@ Public Class bBankWiseCheques
             rsTmp = Nothing
 
         Catch exc As Exception
-            Throw VSTLError(exc, "FillProperties", gModuleName)
+            Throw LANVOVEXError(exc, "FillProperties", gModuleName)
         End Try
 
     End Sub
@@ -226,7 +226,7 @@ Public Class bBankWiseCheques
             rsTmp = Nothing
 
         Catch exc As Exception
-            Throw VSTLError(exc, "FillRs", gModuleName)
+            Throw LANVOVEXError(exc, "FillRs", gModuleName)
         End Try
 
     End Sub
@@ -253,7 +253,7 @@ Public Class bBankWiseCheques
 
 
         Catch exc As Exception
-            Throw VSTLError(exc, "GetRecord", gModuleName)
+            Throw LANVOVEXError(exc, "GetRecord", gModuleName)
         End Try
 
 
@@ -288,7 +288,7 @@ Public Class bBankWiseCheques
                 FillProperties()
             End If
         Catch exc As Exception
-            Throw VSTLError(exc, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(exc, "InsertUpdateRecord", gModuleName)
         End Try
 
     End Function
@@ -301,7 +301,7 @@ Public Class bBankWiseCheques
             objDB = Nothing
 
         Catch exc As Exception
-            Throw VSTLError(exc, "GetListByCity_Dt_Tp", gModuleName)
+            Throw LANVOVEXError(exc, "GetListByCity_Dt_Tp", gModuleName)
         End Try
     End Function
 
@@ -329,7 +329,7 @@ Public Class bBankWiseCheques
             objBranch = Nothing
 
         Catch exc As Exception
-            Throw VSTLError(exc, "IsValidForOperations", gModuleName)
+            Throw LANVOVEXError(exc, "IsValidForOperations", gModuleName)
         End Try
     End Function
     Public Function MarkEntriesOver(ByVal strDetails As String, ByVal lgServiceBr As Integer, ByVal intCityCode As Short, _
@@ -416,7 +416,7 @@ Public Class bBankWiseCheques
 
             objClg = Nothing
         Catch exc As Exception
-            Throw VSTLError(exc, "MarkEntriesOver", gModuleName)
+            Throw LANVOVEXError(exc, "MarkEntriesOver", gModuleName)
         End Try
 
     End Function
@@ -430,7 +430,7 @@ Public Class bBankWiseCheques
             objDB = Nothing
 
         Catch exc As Exception
-            Throw VSTLError(exc, "DeleteRecords", gModuleName)
+            Throw LANVOVEXError(exc, "DeleteRecords", gModuleName)
         End Try
 
 
@@ -501,7 +501,7 @@ Public Class bBankWiseCheques
             End If
 
         Catch exc As Exception
-            Throw VSTLError(exc, "GenerateGLEntry_FileProcess", gModuleName)
+            Throw LANVOVEXError(exc, "GenerateGLEntry_FileProcess", gModuleName)
         End Try
         Return retVal
     End Function
@@ -513,7 +513,7 @@ Public Class bBankWiseCheques
             MarkAsDespToBrn = objData.MarkAsDespToBrn(pBranchId, pCityCode, CDate(pClgDate), pClgType, pSendOpr)
             objData = Nothing
         Catch exc As Exception
-            Throw VSTLError(exc, "MarkAsDespToBrn", gModuleName)
+            Throw LANVOVEXError(exc, "MarkAsDespToBrn", gModuleName)
         End Try
     End Function
 

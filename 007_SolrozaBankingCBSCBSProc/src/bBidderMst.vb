@@ -54,7 +54,7 @@ Public Class bBidderMst
          Me.Photo = IIf(IsDBNull(dr.Item("Photo")), Nothing, dr.Item("Photo"))
 
       Catch ex As Exception
-         Throw VSTLError(ex, "FillProperties", g_modName)
+         Throw LANVOVEXError(ex, "FillProperties", g_modName)
       End Try
    End Sub
 
@@ -80,7 +80,7 @@ Public Class bBidderMst
          dr("Photo") = IIf(IsNothing(Me.Photo), DBNull.Value, Me.Photo)
 
       Catch ex As Exception
-         Throw VSTLError(ex, "FillRs", g_modName)
+         Throw LANVOVEXError(ex, "FillRs", g_modName)
       End Try
    End Sub
 
@@ -100,7 +100,7 @@ Public Class bBidderMst
          End If
 
       Catch ex As Exception
-         Throw VSTLError(ex, "GetRecord", g_modName)
+         Throw LANVOVEXError(ex, "GetRecord", g_modName)
       Finally
          dAccount = Nothing
       End Try
@@ -131,7 +131,7 @@ Public Class bBidderMst
 
 
       Catch ex As Exception
-         Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+         Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
       Finally
          dSales = Nothing
       End Try
@@ -146,7 +146,7 @@ Public Class bBidderMst
          Return dAccount.GetAutoNo()
 
       Catch ex As Exception
-         Throw VSTLError(ex, "GetAutoNo", g_modName)
+         Throw LANVOVEXError(ex, "GetAutoNo", g_modName)
       Finally
          dAccount = Nothing
       End Try
@@ -161,7 +161,7 @@ Public Class bBidderMst
          Return dSales.GetList
 
       Catch ex As Exception
-         Throw VSTLError(ex, "GetList", g_modName)
+         Throw LANVOVEXError(ex, "GetList", g_modName)
       Finally
          dSales = Nothing
       End Try
@@ -173,7 +173,7 @@ Public Class bBidderMst
          ' Same check with BidderAuto fixed at 0.
          retval = CheckLicNumber(mLicNum, 0)
       Catch ex As Exception
-         Throw VSTLError(ex, "CheckLicNumber", g_modName)
+         Throw LANVOVEXError(ex, "CheckLicNumber", g_modName)
       End Try
       Return retval
    End Function
@@ -186,7 +186,7 @@ Public Class bBidderMst
          dBid = New dBidderMst
          retval = dBid.CheckLicNumber(mLicNum, BidderAuto)
       Catch ex As Exception
-         Throw VSTLError(ex, "CheckLicNumber", g_modName)
+         Throw LANVOVEXError(ex, "CheckLicNumber", g_modName)
       Finally
          dBid = Nothing
       End Try
@@ -204,7 +204,7 @@ Public Class bBidderMst
          Return dAccounts.GetUnAuthorisedList(pBranchId, pSpr)
 
       Catch ex As Exception
-         Throw VSTLError(ex, "GetUnAuthorisedList", g_modName)
+         Throw LANVOVEXError(ex, "GetUnAuthorisedList", g_modName)
       Finally
          dAccounts = Nothing
       End Try
@@ -239,7 +239,7 @@ Public Class bBidderMst
             Return False
          End If
       Catch ex As Exception
-         Throw VSTLError(ex, "Pass", g_modName)
+         Throw LANVOVEXError(ex, "Pass", g_modName)
       End Try
 
    End Function
@@ -268,7 +268,7 @@ Public Class bBidderMst
             Return False
          End If
       Catch ex As Exception
-         Throw VSTLError(ex, "Reject", g_modName)
+         Throw LANVOVEXError(ex, "Reject", g_modName)
       End Try
 
    End Function
@@ -287,7 +287,7 @@ Public Class bBidderMst
          End If
 
       Catch ex As Exception
-         Throw VSTLError(ex, "LicNo", g_modName)
+         Throw LANVOVEXError(ex, "LicNo", g_modName)
       Finally
          dsales = Nothing
       End Try

@@ -368,7 +368,7 @@ Public Class bBillCollection
                 Status = IIf(IsDBNull(.Rows(0)("Status")), 0, .Rows(0)("Status"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -407,7 +407,7 @@ Public Class bBillCollection
                 .Rows(0)("Status") = IIf(Status = 0, DBNull.Value, Status)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRS", gModuleName)
+            Throw LANVOVEXError(ex, "FillRS", gModuleName)
         End Try
     End Sub
 
@@ -433,7 +433,7 @@ Public Class bBillCollection
 
             obj = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -474,7 +474,7 @@ Public Class bBillCollection
 
             obj = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             obj = Nothing
         End Try
@@ -494,7 +494,7 @@ Public Class bBillCollection
             ' the data layer.
             Return obj.CheckFileStatus(pFileName)
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckFileStatus", gModuleName)
+            Throw LANVOVEXError(ex, "CheckFileStatus", gModuleName)
         Finally
             obj = Nothing
         End Try
@@ -514,7 +514,7 @@ Public Class bBillCollection
             ' the data layer unchanged.
             Return obj.GetRSUnAutho(pSpr, pStDate, pEndDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRSUnAutho", gModuleName)
+            Throw LANVOVEXError(ex, "GetRSUnAutho", gModuleName)
         Finally
             obj = Nothing
         End Try
@@ -534,7 +534,7 @@ Public Class bBillCollection
             ' GetRSUnAutho.
             Return obj.UpdateUnAutho(pSpr, pWorkingDate, pStDate, pEndDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRSUnAutho", gModuleName)
+            Throw LANVOVEXError(ex, "GetRSUnAutho", gModuleName)
         Finally
             obj = Nothing
         End Try
@@ -554,7 +554,7 @@ Public Class bBillCollection
             ' reject the same set it listed.
             Return obj.RejectRecords(pSpr, pWorkingDate, pStDate, pEndDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "RejectRecords", gModuleName)
+            Throw LANVOVEXError(ex, "RejectRecords", gModuleName)
         Finally
             obj = Nothing
         End Try
@@ -576,7 +576,7 @@ Public Class bBillCollection
             Return obj.GetNextBatchId
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextBatchId", gModuleName)
+            Throw LANVOVEXError(ex, "GetNextBatchId", gModuleName)
         Finally
             obj = Nothing
         End Try
@@ -605,7 +605,7 @@ Public Class bBillCollection
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByDailyAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByDailyAuto", gModuleName)
         Finally
             obj = Nothing
         End Try

@@ -67,7 +67,7 @@ Partial Public Class bBillsCommon
             Dim objBillControl As New bBillsControl
             fCheckCtrlFieldValues = objBillControl.fCheckFieldValues(pFieldName, pCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "fCheckCtrlFieldValues", gModuleName)
+            Throw LANVOVEXError(ex, "fCheckCtrlFieldValues", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -95,7 +95,7 @@ Partial Public Class bBillsCommon
                     If fCheckCtrlFieldValues(EnumClass.BillsControlFields.ServiceTaxCreditAc, pBillType) = 0 Then fChkHOAcValues = False : ErrorStr += GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0052") + "|"
             End Select
         Catch ex As Exception
-            Throw VSTLError(ex, "fChkHOAcValues", gModuleName)
+            Throw LANVOVEXError(ex, "fChkHOAcValues", gModuleName)
         End Try
     End Function
     Public Function PostDailyTrans(ByVal pNodeId As Int16, ByVal pAmount As Double, ByVal pCrDr As Short, ByVal pParticular As String, _
@@ -275,7 +275,7 @@ ChqDateNotBlank:
             End With
             objRunNo = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "PostDailyTrans", gModuleName)
+            Throw LANVOVEXError(ex, "PostDailyTrans", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -295,7 +295,7 @@ ChqDateNotBlank:
                 CStrIntPrd = ""
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "CStrIntPrd", gModuleName)
+            Throw LANVOVEXError(ex, "CStrIntPrd", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -320,7 +320,7 @@ ChqDateNotBlank:
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fIsDueDateChangeAllowed", gModuleName)
+            Throw LANVOVEXError(ex, "fIsDueDateChangeAllowed", gModuleName)
         End Try
     End Function
 
@@ -339,7 +339,7 @@ ChqDateNotBlank:
                 FillLoanInfo(pobjAccounts, pAmount)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "FillLoanInfoCommon", gModuleName)
+            Throw LANVOVEXError(ex, "FillLoanInfoCommon", gModuleName)
         End Try
     End Sub
 
@@ -440,7 +440,7 @@ ChqDateNotBlank:
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillLoanInfo", gModuleName)
+            Throw LANVOVEXError(ex, "FillLoanInfo", gModuleName)
         End Try
     End Sub
 
@@ -472,7 +472,7 @@ ChqDateNotBlank:
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ShowExtraLoanDtl", gModuleName)
+            Throw LANVOVEXError(ex, "ShowExtraLoanDtl", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -623,7 +623,7 @@ ChqDateNotBlank:
             End With
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "FillLoanRepaymentForBRISAREL", gModuleName)
+            Throw LANVOVEXError(ex, "FillLoanRepaymentForBRISAREL", gModuleName)
         Finally
 
         End Try

@@ -9,7 +9,7 @@ Imports Solroza.Banking.CBS.CBSData
 Public Class bBillsControl
     Inherits BusinessCommon
     ''' <summary>
-    ''' Passed to VSTLError together with the method name, so errors raised here can be traced to
+    ''' Passed to LANVOVEXError together with the method name, so errors raised here can be traced to
     ''' this class and method.
     ''' </summary>
     Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bBillsControl"
@@ -359,7 +359,7 @@ Public Class bBillsControl
     ''' Copies row 0 of rsMain into the properties, so rsMain must hold at least one row. NULL
     ''' columns become 0 or "". IIf returns Object, so each value is converted to the property's
     ''' type on assignment. A stored value outside that type's range fails, for example anything
-    ''' over 255 for a Byte property, and the error is rethrown through VSTLError. HOGLAc is not
+    ''' over 255 for a Byte property, and the error is rethrown through LANVOVEXError. HOGLAc is not
     ''' read here and keeps its current value.
     ''' </summary>
     Private Sub FillProperties()
@@ -399,7 +399,7 @@ Public Class bBillsControl
                 CashGLAccount = IIf(IsDBNull(.Rows(0)("CashGLAccount")), 0, .Rows(0)("CashGLAccount"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -457,7 +457,7 @@ Public Class bBillsControl
                 .Rows(0).Item("CashGLAccount") = IIf(CashGLAccount = 0, DBNull.Value, CashGLAccount)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -504,7 +504,7 @@ Public Class bBillsControl
             End If
             dBillsControl = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
 
     End Function
@@ -525,7 +525,7 @@ Public Class bBillsControl
             End If
             dBillsControl = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecForBaseAndCallingCode", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecForBaseAndCallingCode", gModuleName)
         End Try
 
 
@@ -580,7 +580,7 @@ Public Class bBillsControl
             dBillsControl = Nothing
             Return InsertUpdateRecord
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -694,7 +694,7 @@ Public Class bBillsControl
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         End Try
     End Function
 
@@ -710,7 +710,7 @@ Public Class bBillsControl
                 fGetBaseTypeList = dBillsControl.fGetBaseTypeList(0, pBillsType, pControlType)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetBaseTypeList", gModuleName)
+            Throw LANVOVEXError(ex, "fGetBaseTypeList", gModuleName)
         End Try
     End Function
 
@@ -734,7 +734,7 @@ Public Class bBillsControl
             Dim dBillsControl As New dBillsControl
             fGetBaseTypeListForMultipleBT = dBillsControl.fGetBaseTypeListForMultipleBT(intListOpt, pBillModule)
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetBaseTypeListForMultipleBT", gModuleName)
+            Throw LANVOVEXError(ex, "fGetBaseTypeListForMultipleBT", gModuleName)
         End Try
     End Function
 
@@ -747,7 +747,7 @@ Public Class bBillsControl
                 fGetBaseList = dBillsControl.fGetICCIBCBaseList()
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetBaseList", gModuleName)
+            Throw LANVOVEXError(ex, "fGetBaseList", gModuleName)
         End Try
     End Function
 
@@ -774,7 +774,7 @@ Public Class bBillsControl
                 fCheckFieldValues = 0
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "fCheckFieldValues", gModuleName)
+            Throw LANVOVEXError(ex, "fCheckFieldValues", gModuleName)
         End Try
     End Function
 
@@ -783,7 +783,7 @@ Public Class bBillsControl
             Dim dBillsControl As New dBillsControl
             Return dBillsControl.fGetBillTypeForBillsReceive()
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetBillTypeForBillsReceive", gModuleName)
+            Throw LANVOVEXError(ex, "fGetBillTypeForBillsReceive", gModuleName)
         End Try
     End Function
 
@@ -847,7 +847,7 @@ Public Class bBillsControl
                 fIsControlSetForType = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "fIsControlSetForType", gModuleName)
+            Throw LANVOVEXError(ex, "fIsControlSetForType", gModuleName)
         End Try
     End Function
 
@@ -863,7 +863,7 @@ Public Class bBillsControl
                 fEmptyNull = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "fEmptyNull", gModuleName)
+            Throw LANVOVEXError(ex, "fEmptyNull", gModuleName)
         End Try
     End Function
     '19 Oct 2007
@@ -876,7 +876,7 @@ Public Class bBillsControl
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetHOAdvGLAc", gModuleName)
+            Throw LANVOVEXError(ex, "fGetHOAdvGLAc", gModuleName)
         End Try
     End Function
     Public Function GetCodeList() As DataTable
@@ -885,7 +885,7 @@ Public Class bBillsControl
             GetCodeList = objdBills.GetCodeList()
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCodeList", gModuleName)
+            Throw LANVOVEXError(ex, "GetCodeList", gModuleName)
         End Try
     End Function
 
@@ -1163,7 +1163,7 @@ Public Class bBillsControl
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -1175,7 +1175,7 @@ Public Class bBillsControl
         Try
             GetCorrectionBatchID = objRunningNumbers.NextNumber(EnumClass.RunningNumbersEnum.AccountCorrectionBatchNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCorrectionBatchId", gModuleName)
+            Throw LANVOVEXError(ex, "GetCorrectionBatchId", gModuleName)
         End Try
     End Function
 #End Region
@@ -1184,7 +1184,7 @@ Public Class bBillsControl
             Dim objDBills As New dBillsControl
             fGetBaseTypeListForMAS_AIMAS = objDBills.fGetBaseTypeListForMAS_AIMAS(pControlType)
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetBaseTypeListForMAS_AIMAS", gModuleName)
+            Throw LANVOVEXError(ex, "fGetBaseTypeListForMAS_AIMAS", gModuleName)
         End Try
     End Function
 End Class

@@ -10,7 +10,7 @@ Public Class bBillsControlBranch
     Inherits BusinessCommon
 
     ''' <summary>
-    ''' Passed with the method name to VSTLError in every handler, and the result is rethrown, so
+    ''' Passed with the method name to LANVOVEXError in every handler, and the result is rethrown, so
     ''' errors carry this class and method.
     ''' </summary>
     Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bBillsControlBranch"
@@ -246,7 +246,7 @@ Public Class bBillsControlBranch
                 ' Only the first row of rsMain is read, so rsMain must hold at least one row. IIf
                 ' returns Object, and the assignment converts it to the property type at run time.
                 ' A stored value outside the range of a Short property raises an overflow, which
-                ' is rethrown through VSTLError.
+                ' is rethrown through LANVOVEXError.
                 BranchCode = IIf(IsDBNull(.Rows(0).Item("branchcode")), 0, .Rows(0).Item("branchcode"))
                 Code = IIf(IsDBNull(.Rows(0).Item("code")), 0, .Rows(0).Item("code"))
                 lastrunningNo = IIf(IsDBNull(.Rows(0).Item("lastrunningNo")), 0, .Rows(0).Item("lastrunningNo"))
@@ -272,7 +272,7 @@ Public Class bBillsControlBranch
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -311,7 +311,7 @@ Public Class bBillsControlBranch
                 .Rows(0).Item("PartyNature") = IIf(PartyNature = "", DBNull.Value, PartyNature)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -344,7 +344,7 @@ Public Class bBillsControlBranch
             lObj = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
 
     End Function
@@ -370,7 +370,7 @@ Public Class bBillsControlBranch
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecForBasenCallCode", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecForBasenCallCode", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -415,7 +415,7 @@ Public Class bBillsControlBranch
             lObj = Nothing
             Return lRet
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -427,7 +427,7 @@ Public Class bBillsControlBranch
             lObj = New bCommission
             Return lObj.GetPatternList(pValueType)
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetCommiPostReturnList", gModuleName)
+            Throw LANVOVEXError(ex, "fGetCommiPostReturnList", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -469,7 +469,7 @@ Public Class bBillsControlBranch
                     If Not fValidICCCtrl() Then IsValid = False
             End Select
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -499,7 +499,7 @@ Public Class bBillsControlBranch
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "fValidOCCCtrl", gModuleName)
+            Throw LANVOVEXError(ex, "fValidOCCCtrl", gModuleName)
         End Try
 
 
@@ -564,7 +564,7 @@ Public Class bBillsControlBranch
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "fValidICCCtrl", gModuleName)
+            Throw LANVOVEXError(ex, "fValidICCCtrl", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -579,7 +579,7 @@ Public Class bBillsControlBranch
             lObj = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetNextOCCOBCNumber", gModuleName)
+            Throw LANVOVEXError(ex, "fGetNextOCCOBCNumber", gModuleName)
         End Try
     End Function
 
@@ -693,7 +693,7 @@ Public Class bBillsControlBranch
             If intDDAuthoSign2 <> DDAuthoSign2 Then bDataChanged = True : mModifiedData.AddChanges(BranchCode, iBatchID, "BillsControlBranch", "DDAuthoSign2", CStr(intDDAuthoSign2), "Old DDAuthoSign2 : " & CStr(intDDAuthoSign2), CStr(DDAuthoSign2), "New DDAuthoSign2 : " & DDAuthoSign2, Code, 0, WorkingDate, LastCorrectionOpr, 0, 0, 0, DBNull.Value, lReferenceNo, 0, Val(lCorrectionFinYear), Nothing)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -706,7 +706,7 @@ Public Class bBillsControlBranch
         Try
             Return lRunningNum.NextNumber(RunningNumbersEnum.iMainCorrectionBatchID)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCorrectionBatchId", gModuleName)
+            Throw LANVOVEXError(ex, "GetCorrectionBatchId", gModuleName)
         End Try
     End Function
 End Class

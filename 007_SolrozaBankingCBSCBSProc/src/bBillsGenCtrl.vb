@@ -190,7 +190,7 @@ Public Class bBillsGenCtrl
             With rsMain
                 ' A DBNull column loads as 0. The IIf result is an Object narrowed to the property
                 ' type, so a stored value above 32767 in a Short setting raises an overflow, which
-                ' is rethrown through VSTLError.
+                ' is rethrown through LANVOVEXError.
                 Me.ICCAdviceNoGenerate = IIf(IsDBNull(.Rows(0).Item("ICCAdviceNoGenerate")) = True, 0, .Rows(0).Item("ICCAdviceNoGenerate"))
                 Me.ICCTypewiseRemittance = IIf(IsDBNull(.Rows(0).Item("ICCTypewiseRemittance")) = True, 0, .Rows(0).Item("ICCTypewiseRemittance"))
                 Me.ICCBookingInBatch = IIf(IsDBNull(.Rows(0).Item("ICCBookingInBatch")) = True, 0, .Rows(0).Item("ICCBookingInBatch"))
@@ -207,7 +207,7 @@ Public Class bBillsGenCtrl
                 Me.CreditIntAfterDays = IIf(IsDBNull(.Rows(0).Item("CreditIntAfterDays")) = True, 0, .Rows(0).Item("CreditIntAfterDays"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -235,7 +235,7 @@ Public Class bBillsGenCtrl
                 .Rows(0).Item("CreditIntAfterDays") = IIf(Me.CreditIntAfterDays = 0, System.DBNull.Value, Me.CreditIntAfterDays)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -258,7 +258,7 @@ Public Class bBillsGenCtrl
             db = Nothing
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -295,7 +295,7 @@ Public Class bBillsGenCtrl
             db = Nothing
             Return ret
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -307,7 +307,7 @@ Public Class bBillsGenCtrl
         Try
             GetCorrectionBatchID = rn.NextNumber(RunningNumbersEnum.BatchIDNumber)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCorrectionBatchId", gModuleName)
+            Throw LANVOVEXError(ex, "GetCorrectionBatchId", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -477,7 +477,7 @@ Public Class bBillsGenCtrl
                          0, 0, System.DBNull.Value, PrintACOld, 0.0, Val(CStr(AccountNo)), Nothing)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
     End Sub
 

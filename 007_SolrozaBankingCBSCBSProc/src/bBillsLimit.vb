@@ -223,7 +223,7 @@ Public Class bBillsLimit
                 UnUsedLimit = sanctionlimit - usedlimit
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -275,7 +275,7 @@ Public Class bBillsLimit
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -332,7 +332,7 @@ Public Class bBillsLimit
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -374,7 +374,7 @@ Public Class bBillsLimit
             dataObj = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -443,7 +443,7 @@ Public Class bBillsLimit
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         End Try
     End Function
 
@@ -453,7 +453,7 @@ Public Class bBillsLimit
             Return objBranchMaster.GetRecord(BranchCode)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fValidateBranhCode", gModuleName)
+            Throw LANVOVEXError(ex, "fValidateBranhCode", gModuleName)
         End Try
     End Function
 
@@ -464,7 +464,7 @@ Public Class bBillsLimit
             objAccount = New bAccounts
             Return objAccount.GetRecord(pAcNo, Nothing, 0, 0, True, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "fValidateAcNo", gModuleName)
+            Throw LANVOVEXError(ex, "fValidateAcNo", gModuleName)
         End Try
     End Function
 
@@ -481,7 +481,7 @@ Public Class bBillsLimit
             End If
             Return False
         Catch ex As Exception
-            Throw VSTLError(ex, "fChkIfDuplicate", gModuleName)
+            Throw LANVOVEXError(ex, "fChkIfDuplicate", gModuleName)
         End Try
     End Function
 

@@ -95,7 +95,7 @@ Public Class bBimbMaster
 
             End With
         Catch EX As Exception
-            Throw VSTLError(EX, "FillProperties", gModuleName)
+            Throw LANVOVEXError(EX, "FillProperties", gModuleName)
         End Try
 
     End Sub
@@ -117,7 +117,7 @@ Public Class bBimbMaster
             row("Operator") = IIf(Me.OperatorID <= 0, DBNull.Value, Me.OperatorID)
             row("EntryTime") = IIf(IsDateNull(Me.EntryTime) = True, Nothing, Me.EntryTime)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
 
     End Sub
@@ -140,7 +140,7 @@ Public Class bBimbMaster
             End If
 
         Catch EX As Exception
-            Throw VSTLError(EX, "GetRecord", gModuleName)
+            Throw LANVOVEXError(EX, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef UpdateMode As Enums.EnumClass.DataUpdateEnum) As Boolean
@@ -164,7 +164,7 @@ Public Class bBimbMaster
             FillProperties()
             ObjData = Nothing
         Catch EX As Exception
-            Throw VSTLError(EX, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(EX, "InsertUpdateRecord", gModuleName)
         End Try
         Return retval
     End Function
@@ -177,7 +177,7 @@ Public Class bBimbMaster
             objData = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
         Return rsList
     End Function
@@ -199,7 +199,7 @@ Public Class bBimbMaster
             End If
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         End Try
     End Function
 
@@ -212,7 +212,7 @@ Public Class bBimbMaster
             objData = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
         Return rsList
     End Function
@@ -227,7 +227,7 @@ Public Class bBimbMaster
             obj = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteBimb", gModuleName)
+            Throw LANVOVEXError(ex, "DeleteBimb", gModuleName)
 
         End Try
         Return IsSucess

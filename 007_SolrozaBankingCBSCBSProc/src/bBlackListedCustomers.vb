@@ -14,7 +14,7 @@ Public Class bBlackListedCustomers
 	Inherits BusinessCommon
 	
 	''' <summary>
-	''' Passed to VSTLError together with the method name whenever an error is rethrown.
+	''' Passed to LANVOVEXError together with the method name whenever an error is rethrown.
 	''' </summary>
 	Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bBlackListedCustomers"
 	
@@ -570,7 +570,7 @@ Public Class bBlackListedCustomers
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             rsTemp = Nothing
         End Try
@@ -591,7 +591,7 @@ Public Class bBlackListedCustomers
                 GetRecordByCustNo = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             rsTemp = Nothing
         End Try
@@ -608,7 +608,7 @@ Public Class bBlackListedCustomers
             rsTemp = New dBlackListedCustomers
             CheckBlackListed = rsTemp.CheckBlackListed(pCustNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckBlackListed", gModuleName)
+            Throw LANVOVEXError(ex, "CheckBlackListed", gModuleName)
         Finally
             rsTemp = Nothing
         End Try
@@ -670,13 +670,13 @@ Public Class bBlackListedCustomers
 
             rsTemp = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
 	End Function
 	
 	''' <summary>
 	''' Searches by name, identity documents and phone numbers without changing the loaded entry.
-	''' There is no Try here, so data-layer errors reach the caller unwrapped by VSTLError.
+	''' There is no Try here, so data-layer errors reach the caller unwrapped by LANVOVEXError.
 	''' </summary>
 	Public Function GetRecord(ByVal FirstName As String, ByVal MiddleName As String, ByVal LastName As String, ByVal LicenceNo As String, ByVal PassportNumber As String, ByVal PAN As String, Optional ByVal tazkiraNo As String = "", Optional ByVal strPhone As String = "", Optional ByVal strCellPhone As String = "", Optional ByVal strOffPhone As String = "") As DataTable
         Dim rsTemp As dBlackListedCustomers
@@ -708,7 +708,7 @@ Public Class bBlackListedCustomers
             rsTemp = New dBlackListedCustomers
             GetList = rsTemp.GetList(InstrId, incDeleted, strCon)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             rsTemp = Nothing
         End Try
@@ -723,7 +723,7 @@ Public Class bBlackListedCustomers
             rsTemp = New dBlackListedCustomers
             GetListAuthorisation = rsTemp.GetListAuthorisation(InstrId, incDeleted, strCon, mIsForDirect)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListAuthorisation", gModuleName)
+            Throw LANVOVEXError(ex, "GetListAuthorisation", gModuleName)
         Finally
             rsTemp = Nothing
         End Try
@@ -743,7 +743,7 @@ Public Class bBlackListedCustomers
             rsTemp.IsBlackList = EnumClass.IsBlackListed.Marked
             UpdateCustomer = rsTemp.MarkBlackListed(CustomerNumber, CShort(EnumClass.IsBlackListed.Marked))
         Catch ex As Exception
-            Throw VSTLError(ex, gMethodName, gModuleName)
+            Throw LANVOVEXError(ex, gMethodName, gModuleName)
         Finally
             rsTemp = Nothing
         End Try
@@ -810,7 +810,7 @@ Public Class bBlackListedCustomers
                 UpdateChangeHistory(9999, "BlackListedCustomers", mvarAutoId, iSpr, mvarAuthorised, CorrectedNode, mvarAutoId, Nothing, Nothing)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "PassRejectForEntry", gModuleName)
+            Throw LANVOVEXError(ex, "PassRejectForEntry", gModuleName)
         Finally
             ' Rs is assigned only on the pass branch, so after a reject or the early exit it is
             ' Nothing and nothing is disposed.
@@ -844,7 +844,7 @@ Public Class bBlackListedCustomers
         Try
             InsertDataForBlackListCustomer = rsTemp.InsertDataForBlackListCustomer(pCustNo, pFirstName, pMiddleName, pLastName, pTrnDate, pBranchcode, pOpr, pTerminalid, strBlackListedRemarks)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertDataForBlackListCustomer", gModuleName)
+            Throw LANVOVEXError(ex, "InsertDataForBlackListCustomer", gModuleName)
         Finally
             rsTemp = Nothing
         End Try
@@ -911,7 +911,7 @@ Public Class bBlackListedCustomers
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "PassRejectForEntry", gModuleName)
+            Throw LANVOVEXError(ex, "PassRejectForEntry", gModuleName)
         Finally
             If Rs IsNot Nothing Then
                 Rs.Clear()
@@ -1094,7 +1094,7 @@ Public Class bBlackListedCustomers
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
 
     End Sub

@@ -175,7 +175,7 @@ Public Class bBondControl
                 .Item("LastCommApplDate") = IIf(IsDate(LastCommApplDate) = False, DBNull.Value, LastCommApplDate)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -207,7 +207,7 @@ Public Class bBondControl
                 LastCommApplDate = IIf(IsDBNull(.Item("LastCommApplDate")) = True, 0, .Item("LastCommApplDate"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 #End Region
@@ -226,7 +226,7 @@ Public Class bBondControl
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
         Return GetRecord
     End Function
@@ -235,7 +235,7 @@ Public Class bBondControl
         Try
             GetList = New dBondControl().GetList(CurrencyCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
     Public Function DeleteRecord(ByVal Code As Integer) As Boolean
@@ -243,7 +243,7 @@ Public Class bBondControl
         Try
             Return New dBondControl().DeleteRecord(Code)
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteRecord", gModuleName)
+            Throw LANVOVEXError(ex, "DeleteRecord", gModuleName)
         End Try
     End Function
     Public Function IsValid() As Boolean
@@ -343,7 +343,7 @@ Public Class bBondControl
             IsValid = True
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         Finally
             ObjCur = Nothing
             objAcc = Nothing
@@ -371,7 +371,7 @@ Public Class bBondControl
             FillProperties()
             obj = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 

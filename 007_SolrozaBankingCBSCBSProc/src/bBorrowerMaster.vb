@@ -10,7 +10,7 @@ Public Class bBorrowerMaster
     Inherits BusinessCommon
 
     ''' <summary>
-    ''' Passed with each procedure name to VSTLError, so a rethrown error shows which member of this
+    ''' Passed with each procedure name to LANVOVEXError, so a rethrown error shows which member of this
     ''' class failed.
     ''' </summary>
     Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bBorrowerMaster"
@@ -348,7 +348,7 @@ Public Class bBorrowerMaster
 
     ''' <summary>
     ''' Expects rsMain to have at least one row. If it is empty, Rows(0) throws and the error is
-    ''' rethrown through VSTLError. Only GetRecord calls this, and only after checking the row
+    ''' rethrown through LANVOVEXError. Only GetRecord calls this, and only after checking the row
     ''' count.
     ''' </summary>
     Private Sub FillProperties()
@@ -402,7 +402,7 @@ Public Class bBorrowerMaster
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, cProcName, gModuleName)
+            Throw LANVOVEXError(ex, cProcName, gModuleName)
         End Try
     End Sub
 
@@ -453,7 +453,7 @@ Public Class bBorrowerMaster
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, cProcName, gModuleName)
+            Throw LANVOVEXError(ex, cProcName, gModuleName)
         End Try
     End Sub
 
@@ -481,7 +481,7 @@ Public Class bBorrowerMaster
 
             lDBConfig = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, cProcName, gModuleName)
+            Throw LANVOVEXError(ex, cProcName, gModuleName)
         End Try
     End Function
 
@@ -528,7 +528,7 @@ Public Class bBorrowerMaster
 
             Return lResult
         Catch ex As Exception
-            Throw VSTLError(ex, cProcName, gModuleName)
+            Throw LANVOVEXError(ex, cProcName, gModuleName)
         End Try
     End Function
 

@@ -187,7 +187,7 @@ Public Class bBrGradeAcTypeCharges
                 Status = IIf(IsDBNull(.Rows(0).Item("Status")), 0, .Rows(0).Item("Status"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -215,7 +215,7 @@ Public Class bBrGradeAcTypeCharges
                 .Rows(0).Item("Status") = IIf(Status = 0, DBNull.Value, Status)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -238,7 +238,7 @@ Public Class bBrGradeAcTypeCharges
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             dBrGrAcTypeChgs = Nothing
         End Try
@@ -258,7 +258,7 @@ Public Class bBrGradeAcTypeCharges
                 dBrGrAcTypeChgs = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForBrGradeAcType", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordForBrGradeAcType", gModuleName)
         Finally
             dBrGrAcTypeChgs = Nothing
         End Try
@@ -316,7 +316,7 @@ Public Class bBrGradeAcTypeCharges
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             dBrGrAcTypeChgs = Nothing
         End Try
@@ -334,7 +334,7 @@ Public Class bBrGradeAcTypeCharges
             End If
             IsValid = True
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         End Try
     End Function
 
@@ -344,7 +344,7 @@ Public Class bBrGradeAcTypeCharges
             ' InsertUpdateRecord.
             rsDetail = dtDetail
         Catch ex As Exception
-            Throw VSTLError(ex, "LetAppliedChargesNo", gModuleName)
+            Throw LANVOVEXError(ex, "LetAppliedChargesNo", gModuleName)
         End Try
     End Function
 
@@ -354,7 +354,7 @@ Public Class bBrGradeAcTypeCharges
             dBrGrAcTypeChgs = New dBrGradeAcTypeCharges
             Return dBrGrAcTypeChgs.GetChosenChargesForBrGrAcType(pBrGradeId, pAcTypeId, pCurrencyCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAppliedChargesNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetAppliedChargesNo", gModuleName)
         Finally
             dBrGrAcTypeChgs = Nothing
         End Try
@@ -366,7 +366,7 @@ Public Class bBrGradeAcTypeCharges
             dBrGrAcTypeChgs = New dBrGradeAcTypeCharges
             Return dBrGrAcTypeChgs.GetChargesForBrGrAcType(pBrGradeId, pAcTypeId, pCurrencyCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetChargesForBrGrAcType", gModuleName)
+            Throw LANVOVEXError(ex, "GetChargesForBrGrAcType", gModuleName)
         Finally
             dBrGrAcTypeChgs = Nothing
         End Try
@@ -391,7 +391,7 @@ Public Class bBrGradeAcTypeCharges
                 Next
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsChargeApplicableForBrAcType", gModuleName)
+            Throw LANVOVEXError(ex, "IsChargeApplicableForBrAcType", gModuleName)
         Finally
             dBrGrAcTypeChgs = Nothing
         End Try
@@ -403,7 +403,7 @@ Public Class bBrGradeAcTypeCharges
             dBrGrAcTypeChgs = New dBrGradeAcTypeCharges
             Return dBrGrAcTypeChgs.IsValidAcNo(pAcType, pAcNo, pCurrencyCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidAcNo", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidAcNo", gModuleName)
         Finally
             dBrGrAcTypeChgs = Nothing
         End Try
@@ -434,7 +434,7 @@ Public Class bBrGradeAcTypeCharges
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "PassReject", gModuleName)
+            Throw LANVOVEXError(ex, "PassReject", gModuleName)
         Finally
            
         End Try
@@ -446,7 +446,7 @@ Public Class bBrGradeAcTypeCharges
             dBrGrAcTypeChgs = New dBrGradeAcTypeCharges
             Return dBrGrAcTypeChgs.GetListForPatternNos()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForPatternNos", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForPatternNos", gModuleName)
         Finally
             dBrGrAcTypeChgs = Nothing
         End Try
@@ -458,7 +458,7 @@ Public Class bBrGradeAcTypeCharges
             dBrGrAcTypeChgs = New dBrGradeAcTypeCharges
             Return dBrGrAcTypeChgs.CopyEntries(pFromBrGrade, pToBrGrade, pFromCurrencyCode, pToCurrencyCode, pFromAcType, pToAcType)
         Catch ex As Exception
-            Throw VSTLError(ex, "CopyEntries", gModuleName)
+            Throw LANVOVEXError(ex, "CopyEntries", gModuleName)
         Finally
             dBrGrAcTypeChgs = Nothing
         End Try
@@ -470,7 +470,7 @@ Public Class bBrGradeAcTypeCharges
             dBrGrAcTypeChgs = New dBrGradeAcTypeCharges
             Return dBrGrAcTypeChgs.CancelCopyEntries(pToBrGrade, pToAcType)
         Catch ex As Exception
-            Throw VSTLError(ex, "CancelCopyEntries", gModuleName)
+            Throw LANVOVEXError(ex, "CancelCopyEntries", gModuleName)
         Finally
             dBrGrAcTypeChgs = Nothing
         End Try
@@ -504,7 +504,7 @@ Public Class bBrGradeAcTypeCharges
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPlAcForAcNoandChargeNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetPlAcForAcNoandChargeNo", gModuleName)
         Finally
             dAc = Nothing
             bBrMaster = Nothing
@@ -589,7 +589,7 @@ Public Class bBrGradeAcTypeCharges
             Next
            
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateCharges", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateCharges", gModuleName)
         End Try
     End Function
 
@@ -600,7 +600,7 @@ Public Class bBrGradeAcTypeCharges
             dbChgs = New dBrGradeAcTypeCharges
             Return dbChgs.GetRecordByGradeAcTypeCurrency(pBrGradeId, pAcType, CurrencyCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateCharges", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateCharges", gModuleName)
         End Try
     End Function
 
@@ -614,7 +614,7 @@ Public Class bBrGradeAcTypeCharges
             dbChgs = New dBrGradeAcTypeCharges
             Return dbChgs.GetRecord(pBrGradeId, pAcType, CurrenctCode, ChargesNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -625,7 +625,7 @@ Public Class bBrGradeAcTypeCharges
             dbChgs = New dBrGradeAcTypeCharges
             Return dbChgs.GetRecordByGradeCurrency(pBrGradeId, CurrenctCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByGradeCurrency", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByGradeCurrency", gModuleName)
         End Try
     End Function
 
@@ -672,7 +672,7 @@ Public Class bBrGradeAcTypeCharges
             dtSourceCharges.Dispose()
             dtSourceCharges = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "CopyCharges", gModuleName)
+            Throw LANVOVEXError(ex, "CopyCharges", gModuleName)
         End Try
 
     End Function
@@ -858,7 +858,7 @@ Public Class bBrGradeAcTypeCharges
             
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
     End Sub
 
@@ -871,7 +871,7 @@ Public Class bBrGradeAcTypeCharges
         Try
             GetCorrectionBatchID = runningNum.NextNumber(EnumClass.RunningNumbersEnum.AUTOCORRECTION)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCorrectionBatchId", gModuleName)
+            Throw LANVOVEXError(ex, "GetCorrectionBatchId", gModuleName)
         End Try
     End Function
 

@@ -6,7 +6,7 @@ Imports Solroza.Banking.CBS.Functions
 
 ''' <summary>
 ''' Business-layer entry point for branch day end and year end. Most methods hand off to
-''' dBranchDayEnd or dTrialBalance and wrap any exception through VSTLError with the method name.
+''' dBranchDayEnd or dTrialBalance and wrap any exception through LANVOVEXError with the method name.
 ''' </summary>
 Public Class bBranchDayEnd
     Inherits BusinessCommon
@@ -45,7 +45,7 @@ Public Class bBranchDayEnd
             dDayEnd = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedList", gModuleName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedList", gModuleName)
         End Try
     End Function
 
@@ -61,7 +61,7 @@ Public Class bBranchDayEnd
             Prop = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedList", gModuleName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedList", gModuleName)
         End Try
     End Function
 
@@ -76,7 +76,7 @@ Public Class bBranchDayEnd
             Prop = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthoReleaseClearingList", gModuleName)
+            Throw LANVOVEXError(ex, "GetUnAuthoReleaseClearingList", gModuleName)
         End Try
     End Function
 
@@ -123,7 +123,7 @@ Public Class bBranchDayEnd
             ' throwing.
             Return True
         Catch exp As Exception
-            Throw VSTLError(exp, "GetBusinessHourEODTotals", gModuleName)
+            Throw LANVOVEXError(exp, "GetBusinessHourEODTotals", gModuleName)
         End Try
     End Function
 
@@ -169,7 +169,7 @@ Public Class bBranchDayEnd
                 End If
             End If
         Catch exp As Exception
-            Throw VSTLError(exp, "DoBranchDayEnd", gModuleName)
+            Throw LANVOVEXError(exp, "DoBranchDayEnd", gModuleName)
         End Try
     End Function
 
@@ -183,7 +183,7 @@ Public Class bBranchDayEnd
             End If
             dBranchDayEnd = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTodayStmtPrnAcs", gModuleName)
+            Throw LANVOVEXError(ex, "GetTodayStmtPrnAcs", gModuleName)
         End Try
     End Function
 
@@ -199,7 +199,7 @@ Public Class bBranchDayEnd
             End If
             dDayEnd = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSuppleRS", gModuleName)
+            Throw LANVOVEXError(ex, "GetSuppleRS", gModuleName)
         End Try
     End Function
     Public Function GetSuppleRSNew(ByVal pDate As Date, ByVal pCrDr As EnumClass.eSupplimentryOpt, Optional ByVal pBrCode As Object = Nothing, Optional ByVal pCurrencyCode As String = "", Optional ByVal mFromType As Integer = 0, Optional ByVal mTotype As Integer = 0, Optional ByVal pUseReportingServer As Boolean = False, Optional ByVal mGenVoucher As Int16 = 0, Optional ByVal trnasctionType As Int16 = 0, Optional ByVal mGenIntVoucher As Int16 = 0, Optional ByVal blnOnlySystemGen As Boolean = False, Optional ByVal blnExcludeSysGen As Boolean = False, Optional ByVal pNoCHGVouchers As Boolean = False, Optional ByVal pNoATMVouchers As Boolean = False, Optional ByVal pNoInterBrVouchers As Boolean = False) As DataTable
@@ -213,7 +213,7 @@ Public Class bBranchDayEnd
             End If
             dDayEnd = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSuppleRSNew", gModuleName)
+            Throw LANVOVEXError(ex, "GetSuppleRSNew", gModuleName)
         End Try
     End Function
 
@@ -227,7 +227,7 @@ Public Class bBranchDayEnd
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTodaysChrgsVchRS", gModuleName)
+            Throw LANVOVEXError(ex, "GetTodaysChrgsVchRS", gModuleName)
         End Try
     End Function
 
@@ -241,7 +241,7 @@ Public Class bBranchDayEnd
 
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTodaysIntVchRs", gModuleName)
+            Throw LANVOVEXError(ex, "GetTodaysIntVchRs", gModuleName)
         End Try
     End Function
 
@@ -271,7 +271,7 @@ Public Class bBranchDayEnd
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCashBookRs", gModuleName)
+            Throw LANVOVEXError(ex, "GetCashBookRs", gModuleName)
         End Try
     End Function
 
@@ -290,7 +290,7 @@ Public Class bBranchDayEnd
                 GetGLPLRS = dTrialBalance.GenerateGLPL(pDate, pBranchCode, pdblCurRate, 0, pCurrencyCode, pConsolidated, pConsoleCurrency)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetGLPLRS", gModuleName)
+            Throw LANVOVEXError(ex, "GetGLPLRS", gModuleName)
         End Try
     End Function
 
@@ -337,7 +337,7 @@ Public Class bBranchDayEnd
             End If
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetTrialBalRs", gModuleName)
+            Throw LANVOVEXError(ex, "GetTrialBalRs", gModuleName)
         End Try
     End Function
 
@@ -366,7 +366,7 @@ Public Class bBranchDayEnd
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetProfitLossRs", gModuleName)
+            Throw LANVOVEXError(ex, "GetProfitLossRs", gModuleName)
         End Try
     End Function
 
@@ -379,7 +379,7 @@ Public Class bBranchDayEnd
             dDraftBankerCheques.GetTotalNosDDBCInstrNotPrinted(pBranchID, pTrnDate, pBranchSel, rtnlgDDNos, rtnlgBCNos)
             dDraftBankerCheques = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTotalNosDDBCInstrNotPrinted", gModuleName)
+            Throw LANVOVEXError(ex, "GetTotalNosDDBCInstrNotPrinted", gModuleName)
         End Try
     End Function
 
@@ -390,7 +390,7 @@ Public Class bBranchDayEnd
             Dim dCashierDenom As New dBranchDayEnd
             dCashierDenom = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCashierDenominationString", gModuleName)
+            Throw LANVOVEXError(ex, "GetCashierDenominationString", gModuleName)
         End Try
     End Function
 
@@ -424,7 +424,7 @@ Public Class bBranchDayEnd
             End If
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "PLBalanceInitForYearEnd", gModuleName)
+            Throw LANVOVEXError(ex, "PLBalanceInitForYearEnd", gModuleName)
         Finally
             dDayEnd = Nothing
         End Try
@@ -435,7 +435,7 @@ Public Class bBranchDayEnd
         Dim dblPLInitGLACno As Double
         Dim dblGLAcno As Double
         ' CDate throws if pWorkingDate isn't a date. The exception is raised before the Try block,
-        ' so it isn't wrapped by VSTLError.
+        ' so it isn't wrapped by LANVOVEXError.
         Dim BalanceUpdateFld As String = "DraftGLBalances" & Year(CDate(pWorkingDate))
         Try
             Dim dDayEnd As New dBranchDayEnd
@@ -458,7 +458,7 @@ Public Class bBranchDayEnd
             End If
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "DraftGLBalInitForYearEnd", gModuleName)
+            Throw LANVOVEXError(ex, "DraftGLBalInitForYearEnd", gModuleName)
         End Try
     End Function
 
@@ -477,7 +477,7 @@ Public Class bBranchDayEnd
             End If
             dblSystemVoucherNos = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "VoucherNoInitProcess", gModuleName)
+            Throw LANVOVEXError(ex, "VoucherNoInitProcess", gModuleName)
         End Try
     End Function
 
@@ -495,7 +495,7 @@ Public Class bBranchDayEnd
             End If
             BankPara = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "YearEndDateChangeProcess", gModuleName)
+            Throw LANVOVEXError(ex, "YearEndDateChangeProcess", gModuleName)
         End Try
     End Function
 
@@ -548,7 +548,7 @@ Public Class bBranchDayEnd
                 .InsertUpdateRecord(DataUpdateEnum.AllData_Insert)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "GeneratePLInitEntry", gModuleName)
+            Throw LANVOVEXError(ex, "GeneratePLInitEntry", gModuleName)
         End Try
     End Function
 
@@ -593,7 +593,7 @@ Public Class bBranchDayEnd
                 .InsertUpdateRecord(DataUpdateEnum.AllData_Insert)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateDraftGLInitEntry", gModuleName)
+            Throw LANVOVEXError(ex, "GenerateDraftGLInitEntry", gModuleName)
         End Try
     End Function
 
@@ -632,7 +632,7 @@ Public Class bBranchDayEnd
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidForYearEnd", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidForYearEnd", gModuleName)
         End Try
     End Function
 
@@ -662,7 +662,7 @@ Public Class bBranchDayEnd
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckTellerGLAcClosingBalance", gModuleName)
+            Throw LANVOVEXError(ex, "CheckTellerGLAcClosingBalance", gModuleName)
         End Try
     End Function
 
@@ -672,7 +672,7 @@ Public Class bBranchDayEnd
             GetSnapReport = ObjBranchDayEnd.GetSnapReport(RepType, FDate, mWorkingDate, mBranchCode, mFromBranch, mToBranch)
             ObjBranchDayEnd = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSnapReport", gModuleName)
+            Throw LANVOVEXError(ex, "GetSnapReport", gModuleName)
         End Try
     End Function
 
@@ -684,7 +684,7 @@ Public Class bBranchDayEnd
             ObjGetAllUnAuthorisedList = dDayEnd.GetAllUnAuthorisedList(BranchID, CanGoAhead)
             dDayEnd = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAllUnAuthorisedList", gModuleName)
+            Throw LANVOVEXError(ex, "GetAllUnAuthorisedList", gModuleName)
         End Try
         Return ObjGetAllUnAuthorisedList
     End Function
@@ -694,7 +694,7 @@ Public Class bBranchDayEnd
             Dim ObjAccountListOpenWithzerobalance As dBranchDayEnd = New dBranchDayEnd()
             GetAccountListOpenWithzerobalance = ObjAccountListOpenWithzerobalance.GetAccountListOpenWithzerobalance(pBranchId, pWorkingDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAccountListOpenWithzerobalance", gModuleName)
+            Throw LANVOVEXError(ex, "GetAccountListOpenWithzerobalance", gModuleName)
 
         End Try
     End Function
@@ -708,7 +708,7 @@ Public Class bBranchDayEnd
             Dim ObjTellerToTellerAck As dBranchDayEnd = New dBranchDayEnd
             GetPendingTellerToTellerAck = ObjTellerToTellerAck.GetPendingTellerToTellerAck(lgBranchId, pDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPendingTellerToTellerAck", gModuleName)
+            Throw LANVOVEXError(ex, "GetPendingTellerToTellerAck", gModuleName)
         End Try
     End Function
 
@@ -718,7 +718,7 @@ Public Class bBranchDayEnd
             Dim ObjCurrencyConversionPayments As dBranchDayEnd = New dBranchDayEnd
             GetPendingCurrencyConversionPayments = ObjCurrencyConversionPayments.GetPendingCurrencyConversionPayments(lgBranchId)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPendingCurrencyConversionPayments", gModuleName)
+            Throw LANVOVEXError(ex, "GetPendingCurrencyConversionPayments", gModuleName)
         End Try
 
     End Function
@@ -727,7 +727,7 @@ Public Class bBranchDayEnd
             Dim ObjChequeBookRequest As dBranchDayEnd = New dBranchDayEnd
             GetPendingChequeBookRequest = ObjChequeBookRequest.GetPendingChequeBookRequest(lgBranchId, pDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPendingChequeBookRequest", gModuleName)
+            Throw LANVOVEXError(ex, "GetPendingChequeBookRequest", gModuleName)
         End Try
     End Function
     Public Function GetInvalidOpenedDeposits(ByVal lgBranchId As Integer, ByVal pDate As Date) As DataTable
@@ -736,7 +736,7 @@ Public Class bBranchDayEnd
             ObjInvalidOpenedDeposits = New dBranchDayEnd
             GetInvalidOpenedDeposits = ObjInvalidOpenedDeposits.GetInvalidOpenedDeposits(lgBranchId, pDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetInvalidOpenedDeposits", gModuleName)
+            Throw LANVOVEXError(ex, "GetInvalidOpenedDeposits", gModuleName)
         Finally
             ObjInvalidOpenedDeposits = Nothing
         End Try

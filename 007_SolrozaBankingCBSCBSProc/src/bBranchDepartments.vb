@@ -105,7 +105,7 @@ Public Class bBranchDepartments : Inherits Solroza.Banking.CBS.CBSProc.BusinessC
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             dBranchDepartments = Nothing
         End Try
@@ -133,7 +133,7 @@ Public Class bBranchDepartments : Inherits Solroza.Banking.CBS.CBSProc.BusinessC
             InsertUpdateRecord = dBranchDepartments.InsertUpdateRecord(rsMain)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             dBranchDepartments = Nothing
         End Try
@@ -177,7 +177,7 @@ Public Class bBranchDepartments : Inherits Solroza.Banking.CBS.CBSProc.BusinessC
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
     End Sub
 
@@ -190,9 +190,9 @@ Public Class bBranchDepartments : Inherits Solroza.Banking.CBS.CBSProc.BusinessC
 
 
         Catch ex As Exception
-            ' Errors are not rethrown here. The value from VSTLError is discarded and the caller
+            ' Errors are not rethrown here. The value from LANVOVEXError is discarded and the caller
             ' gets Nothing.
-            VSTLError(ex, "GetBranchDepartmentList", gModuleName)
+            LANVOVEXError(ex, "GetBranchDepartmentList", gModuleName)
             Return Nothing
         Finally
             dBranchDepartments = Nothing

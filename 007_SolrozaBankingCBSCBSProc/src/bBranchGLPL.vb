@@ -107,7 +107,7 @@ Public Class bBranchGLPL
             dBranchGLPL = Nothing
             BranchGLPL = True
         Catch ex As Exception
-            Throw VSTLError(ex, "BranchGLPL", gModuleName)
+            Throw LANVOVEXError(ex, "BranchGLPL", gModuleName)
         End Try
     End Function
 
@@ -131,7 +131,7 @@ Public Class bBranchGLPL
                 OffsiteBalance = IIf(IsDBNull(.Rows(mRow)("OffsiteBalance")) = True, 0, .Rows(mRow)("OffsiteBalance"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     '
@@ -157,7 +157,7 @@ Public Class bBranchGLPL
                 .Rows(mRow)("OffsiteBalance") = IIf(Me.OffsiteBalance = 0, DBNull.Value, OffsiteBalance)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     '
@@ -182,7 +182,7 @@ Public Class bBranchGLPL
             dBranchGLPL = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     '
@@ -212,7 +212,7 @@ Public Class bBranchGLPL
             dBranchGLPL = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -233,7 +233,7 @@ Public Class bBranchGLPL
                 Return False
             End If
             ' Only the first row is used when several match. A DBNull Acno fails the conversion to
-            ' Double and is rethrown through VSTLError.
+            ' Double and is rethrown through LANVOVEXError.
             poutAcno = dt.Rows(0)("Acno")
             ' ToString turns a DBNull name into "".
             poutAcName = dt.Rows(0)("Name").ToString
@@ -242,7 +242,7 @@ Public Class bBranchGLPL
             poutBalance = Val(dt.Rows(0)("ClosingBalance") & "")
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPointerRemitGatewayAc", gModuleName)
+            Throw LANVOVEXError(ex, "GetPointerRemitGatewayAc", gModuleName)
         Finally
             dBranchGLPL = Nothing
             dt = Nothing

@@ -59,7 +59,7 @@ Public Class bBranchGrade
                 Me.GradeDesc = CStr(IIf(IsDBNull(.Rows(mRow)("GradeDesc")) = True, "", .Rows(mRow)("GradeDesc")))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     '
@@ -76,7 +76,7 @@ Public Class bBranchGrade
                 .Rows(mRow)("GradeDesc") = IIf(Me.GradeDesc = "", DBNull.Value, Me.GradeDesc)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     '
@@ -98,7 +98,7 @@ Public Class bBranchGrade
             dBranchGrade = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
 
     End Function
@@ -137,7 +137,7 @@ Public Class bBranchGrade
             dBranchGrade = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -148,7 +148,7 @@ Public Class bBranchGrade
             Return New Solroza.Banking.CBS.CBSData.dBranchGrade().GetList()
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 
@@ -158,7 +158,7 @@ Public Class bBranchGrade
             dBranchGrade = New Solroza.Banking.CBS.CBSData.dBranchGrade
             AutoNo = dBranchGrade.AutoNo()
         Catch ex As Exception
-            Throw VSTLError(ex, "AutoNo", gModuleName)
+            Throw LANVOVEXError(ex, "AutoNo", gModuleName)
         Finally
             dBranchGrade = Nothing
         End Try
@@ -179,7 +179,7 @@ Public Class bBranchGrade
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsExisting", gModuleName)
+            Throw LANVOVEXError(ex, "IsExisting", gModuleName)
         End Try
         Return False
     End Function
@@ -202,7 +202,7 @@ Public Class bBranchGrade
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         End Try
     End Function
     Private Sub RecordChanges()
@@ -244,7 +244,7 @@ Public Class bBranchGrade
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
 
         End Try
 
@@ -258,7 +258,7 @@ Public Class bBranchGrade
         Try
             GetCorrectionBatchID = bRunningNumbers.NextNumber(Enums.EnumClass.RunningNumbersEnum.BatchId)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCorrectionBatchId", gModuleName)
+            Throw LANVOVEXError(ex, "GetCorrectionBatchId", gModuleName)
         End Try
     End Function
 

@@ -136,7 +136,7 @@ Public Class bBranchHOAccounts
 				BrHoAcNo = IIf(IsDBNull( .Rows(0)("BrHoAcNo")), 0,  .Rows(0)("BrHoAcNo"))
 			End With
 		Catch ex As Exception
-			Throw VSTLError(ex, "FillProperties", gModuleName)
+			Throw LANVOVEXError(ex, "FillProperties", gModuleName)
 		End Try
 	End Sub
 	
@@ -163,7 +163,7 @@ Public Class bBranchHOAccounts
 				 .Rows(0)("BrHoAcNo") = BrHoAcNo
 			End With
 		Catch ex As Exception
-			Throw VSTLError(ex, "FillRs", gModuleName)
+			Throw LANVOVEXError(ex, "FillRs", gModuleName)
 		End Try
 	End Sub
 	
@@ -191,7 +191,7 @@ Public Class bBranchHOAccounts
 			objData = Nothing
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetRecord", gModuleName)
+			Throw LANVOVEXError(ex, "GetRecord", gModuleName)
 		End Try
 	End Function
 
@@ -253,7 +253,7 @@ Public Class bBranchHOAccounts
             objData = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 	
@@ -291,7 +291,7 @@ Public Class bBranchHOAccounts
 			End If
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "IsValid", gModuleName)
+			Throw LANVOVEXError(ex, "IsValid", gModuleName)
 		End Try
     End Function
 	
@@ -306,7 +306,7 @@ Public Class bBranchHOAccounts
 			GetList = objData.GetList(pBranchCode)
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetList", gModuleName)
+			Throw LANVOVEXError(ex, "GetList", gModuleName)
 		End Try
 	End Function
 
@@ -334,7 +334,7 @@ Public Class bBranchHOAccounts
 	        objData = Nothing
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetRecordByBr_AcnoCode", gModuleName)
+			Throw LANVOVEXError(ex, "GetRecordByBr_AcnoCode", gModuleName)
 		End Try
 
     End Function
@@ -351,7 +351,7 @@ Public Class bBranchHOAccounts
             objData = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBranchHOAccountsForInterBranch", gModuleName)
+            Throw LANVOVEXError(ex, "GetBranchHOAccountsForInterBranch", gModuleName)
         End Try
 
     End Function
@@ -367,7 +367,7 @@ Public Class bBranchHOAccounts
             objData = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBranchHOAccountsForEBankInterBranch", gModuleName)
+            Throw LANVOVEXError(ex, "GetBranchHOAccountsForEBankInterBranch", gModuleName)
         End Try
 
     End Function
@@ -386,7 +386,7 @@ Public Class bBranchHOAccounts
 			GetBranchHOAccountsForATMInterBranch = objData.GetBranchHOAccountsForATMInterBranch(pTrnHostBranch, pAcHostBranch, pCurrencyCode, pOutTrnHostBrHOAc, pOutAcHostBrHOAc)
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetBranchHOAccountsForATMInterBranch", gModuleName)
+			Throw LANVOVEXError(ex, "GetBranchHOAccountsForATMInterBranch", gModuleName)
 		End Try
 	End Function
 	
@@ -464,7 +464,7 @@ Public Class bBranchHOAccounts
 			rsChanged = Nothing
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "RecordChanges", gModuleName)
+			Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
 		End Try
 	End Sub
 End Class

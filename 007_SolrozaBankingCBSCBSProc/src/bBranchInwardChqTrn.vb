@@ -260,7 +260,7 @@ Public Class bBranchInwardChqTrn
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -301,7 +301,7 @@ Public Class bBranchInwardChqTrn
                 .Rows(0)("ChequeValidity") = IIf(ChequeValidity = 0, DBNull.Value, ChequeValidity)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -320,7 +320,7 @@ Public Class bBranchInwardChqTrn
             GetRecordByStartPage = rsMain.GetRecordByStartPage(StartNo, Pages)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByStartPage", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByStartPage", gModuleName)
         End Try
     End Function
 
@@ -349,7 +349,7 @@ Public Class bBranchInwardChqTrn
             GetRecord = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -386,7 +386,7 @@ Public Class bBranchInwardChqTrn
             InsertUpdateRecord = objData.InsertUpdateRecord(rsMain)
             objData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -399,7 +399,7 @@ Public Class bBranchInwardChqTrn
             Return objData.GetListToMarkReceived(lgBranchId)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToMarkReceived", gModuleName)
+            Throw LANVOVEXError(ex, "GetListToMarkReceived", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -430,7 +430,7 @@ Public Class bBranchInwardChqTrn
             Return objData.InsertUpdateRecord(rsMain)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkAsReceived", gModuleName)
+            Throw LANVOVEXError(ex, "MarkAsReceived", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -560,7 +560,7 @@ Public Class bBranchInwardChqTrn
             PassRejectForMarkReceived = objData.InsertUpdateRecord(rsMain)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PassRejectForMarkReceived", gModuleName)
+            Throw LANVOVEXError(ex, "PassRejectForMarkReceived", gModuleName)
         Finally
             objData = Nothing
             objChequeBookStockTrnHO = Nothing
@@ -578,7 +578,7 @@ Public Class bBranchInwardChqTrn
             Return objData.GetListForReceivedAutho(lgBranchId, pSpr)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForReceivedAutho", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForReceivedAutho", gModuleName)
         Finally
             objData = Nothing
         End Try

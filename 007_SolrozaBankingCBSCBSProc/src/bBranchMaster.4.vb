@@ -27,7 +27,7 @@ Partial Public Class bBranchMaster
                 GetList = Nothing
             End If
         Catch excep As Exception
-            Throw VSTLError(excep, "GetList", g_modName)
+            Throw LANVOVEXError(excep, "GetList", g_modName)
         End Try
     End Function
     Public Function GetListForExport(ByVal intListOpt As myListOptions, Optional ByVal mIsForExportRep As Boolean = False) As DataTable
@@ -43,7 +43,7 @@ Partial Public Class bBranchMaster
                 GetListForExport = Nothing
             End If
         Catch excep As Exception
-            Throw VSTLError(excep, "GetListForExport", g_modName)
+            Throw LANVOVEXError(excep, "GetListForExport", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -58,7 +58,7 @@ Partial Public Class bBranchMaster
             objData = Nothing
             GetLastBranch = rsTemp
         Catch excep As Exception
-            Throw VSTLError(excep, "GetList", g_modName)
+            Throw LANVOVEXError(excep, "GetList", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -79,7 +79,7 @@ Partial Public Class bBranchMaster
                 GetBranchList = Nothing
             End If
         Catch excep As Exception
-            Throw VSTLError(excep, "GetBranchList", g_modName)
+            Throw LANVOVEXError(excep, "GetBranchList", g_modName)
         End Try
     End Function
     Public Function GetAlphaCodes() As DataTable
@@ -87,7 +87,7 @@ Partial Public Class bBranchMaster
             Dim objData As New dBranchMaster
             GetAlphaCodes = objData.GetAlphaCodes
         Catch excep As Exception
-            Throw VSTLError(excep, "GetAlphaCodes", g_modName)
+            Throw LANVOVEXError(excep, "GetAlphaCodes", g_modName)
         End Try
     End Function
     Public Function GetListForBills() As DataTable
@@ -101,7 +101,7 @@ Partial Public Class bBranchMaster
                 GetListForBills = Nothing
             End If
         Catch excep As Exception
-            Throw VSTLError(excep, "GetListForBills", g_modName)
+            Throw LANVOVEXError(excep, "GetListForBills", g_modName)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByVal UpdateMode As DataUpdateEnum) As Boolean
@@ -163,7 +163,7 @@ Partial Public Class bBranchMaster
             End If
 
         Catch excep As Exception
-            Throw VSTLError(excep, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(excep, "InsertUpdateRecord", g_modName)
         End Try
     End Function
     Public Function GetName(ByVal lngBranchcode As Integer) As String
@@ -176,7 +176,7 @@ Partial Public Class bBranchMaster
                 GetName = ""
             End If
         Catch excep As Exception
-            Throw VSTLError(excep, "GetName", g_modName)
+            Throw LANVOVEXError(excep, "GetName", g_modName)
         End Try
     End Function
 
@@ -211,7 +211,7 @@ Partial Public Class bBranchMaster
                 GetWorkingDate = Nothing
             End If
         Catch excep As Exception
-            Throw VSTLError(excep, "GetWorkingDate", g_modName)
+            Throw LANVOVEXError(excep, "GetWorkingDate", g_modName)
         End Try
 
     End Function
@@ -233,7 +233,7 @@ Partial Public Class bBranchMaster
                 CanPostVoucher = False
             End If
         Catch excep As Exception
-            Throw VSTLError(excep, "CanPostVoucher", g_modName)
+            Throw LANVOVEXError(excep, "CanPostVoucher", g_modName)
         End Try
     End Function
 
@@ -253,7 +253,7 @@ Partial Public Class bBranchMaster
                 IsDayEndOver = False
             End If
         Catch excep As Exception
-            Throw VSTLError(excep, "IsDayEndOver", g_modName)
+            Throw LANVOVEXError(excep, "IsDayEndOver", g_modName)
         End Try
     End Function
     Public Function SaveAll()
@@ -266,7 +266,7 @@ Partial Public Class bBranchMaster
         Try
             GetDistinctCityList = objData.GetDistinctCityList
         Catch excep As Exception
-            Throw VSTLError(excep, "GetDistinctCityList", g_modName)
+            Throw LANVOVEXError(excep, "GetDistinctCityList", g_modName)
         End Try
     End Function
     Public Function GetListByOptions(ByVal strCityName As String, ByVal lngFromBranch As Integer, ByVal lngToBranch As Integer) As DataTable
@@ -278,7 +278,7 @@ Partial Public Class bBranchMaster
             rsMain = objData.GetListByOptions(strCityName, lngFromBranch, lngToBranch)
             GetListByOptions = rsMain
         Catch excep As Exception
-            Throw VSTLError(excep, "GetListByOptions", g_modName)
+            Throw LANVOVEXError(excep, "GetListByOptions", g_modName)
         End Try
     End Function
     Public Function GetBranchListByNodalBranchCities(ByVal pNodalBranch As Long, Optional ByVal pIsForSerBr As Boolean = False) As DataTable
@@ -298,7 +298,7 @@ Partial Public Class bBranchMaster
         Catch excep As Exception
             rsMain = Nothing
             objData = Nothing
-            Throw VSTLError(excep, "GetBranchListByNodalBranchCities", g_modName)
+            Throw LANVOVEXError(excep, "GetBranchListByNodalBranchCities", g_modName)
         End Try
     End Function
     Public Function GetBranchesNotCompletedDayEnd() As DataTable
@@ -306,7 +306,7 @@ Partial Public Class bBranchMaster
         Try
             GetBranchesNotCompletedDayEnd = objData.GetBranchesNotCompletedDayEnd
         Catch excep As Exception
-            Throw VSTLError(excep, "GetBranchesNotCompletedDayEnd", g_modName)
+            Throw LANVOVEXError(excep, "GetBranchesNotCompletedDayEnd", g_modName)
         End Try
     End Function
     Public Function GetBranchesCompletedDayEnd() As DataTable
@@ -314,7 +314,7 @@ Partial Public Class bBranchMaster
         Try
             GetBranchesCompletedDayEnd = objData.GetBranchesCompletedDayEnd
         Catch excep As Exception
-            Throw VSTLError(excep, "GetBranchesCompletedDayEnd", g_modName)
+            Throw LANVOVEXError(excep, "GetBranchesCompletedDayEnd", g_modName)
         End Try
     End Function
 
@@ -323,7 +323,7 @@ Partial Public Class bBranchMaster
         Try
             GetBranchListByFrom_ToCityCode = objData.GetBranchListByFrom_ToCityCode(pFromCityCode, pToCityCode)
         Catch excep As Exception
-            Throw VSTLError(excep, "GetBranchesCompletedDayEnd", g_modName)
+            Throw LANVOVEXError(excep, "GetBranchesCompletedDayEnd", g_modName)
         End Try
     End Function
     Public Function GetBranchListByCityCode(ByVal intCityCode As Short) As DataTable
@@ -338,7 +338,7 @@ Partial Public Class bBranchMaster
             End If
 
         Catch excep As Exception
-            Throw VSTLError(excep, "GetBranchListByCityCode", g_modName)
+            Throw LANVOVEXError(excep, "GetBranchListByCityCode", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -354,7 +354,7 @@ Partial Public Class bBranchMaster
                 Return True
             End If
         Catch excep As Exception
-            Throw VSTLError(excep, "GetRecordBySelfBranchCode", g_modName)
+            Throw LANVOVEXError(excep, "GetRecordBySelfBranchCode", g_modName)
         End Try
     End Function
 
@@ -363,7 +363,7 @@ Partial Public Class bBranchMaster
         Try
             GetListForBranchesInCoreBanking = objData.GetListForBranchesInCoreBanking
         Catch excep As Exception
-            Throw VSTLError(excep, "GetListForBranchesInCoreBanking", g_modName)
+            Throw LANVOVEXError(excep, "GetListForBranchesInCoreBanking", g_modName)
         End Try
     End Function
 
@@ -380,7 +380,7 @@ Partial Public Class bBranchMaster
                 End If
             End If
         Catch excep As Exception
-            Throw VSTLError(excep, "IsServiceBranch", g_modName)
+            Throw LANVOVEXError(excep, "IsServiceBranch", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -391,7 +391,7 @@ Partial Public Class bBranchMaster
         Try
             GetBranchConnectionStatus = objData.GetBranchConnectionStatus(pBranchId, pBranchStatus, pWanStatus, pAllowPostingAtHO, pAllowPostingAtBranch)
         Catch excep As Exception
-            Throw VSTLError(excep, "GetBranchConnectionStatus", g_modName)
+            Throw LANVOVEXError(excep, "GetBranchConnectionStatus", g_modName)
         End Try
     End Function
 
@@ -426,7 +426,7 @@ Partial Public Class bBranchMaster
             Dim moCGA As New dBranchMaster
             GetBranchCurrencyWiseTellerBalances = moCGA.GetBranchCurrencyWiseTellerBalances(BranchCode, Indicator, CurrencyCode)
         Catch excep As Exception
-            Throw VSTLError(excep, "GetBranchCurrencyWiseTellerBalances", "bUsers")
+            Throw LANVOVEXError(excep, "GetBranchCurrencyWiseTellerBalances", "bUsers")
         End Try
     End Function
 #Region "IDisposable Support"

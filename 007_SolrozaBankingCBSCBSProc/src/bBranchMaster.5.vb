@@ -986,7 +986,7 @@ Partial Public Class bBranchMaster
             ' rsMain, a missing column, a failed date cast or an overflowing conversion. Fields
             ' compared before the failure may already have set bDataChanged and added entries to
             ' objChangeHistory.
-            Throw basGen.VSTLError(ex, "RecordChanges", g_modName)
+            Throw basGen.LANVOVEXError(ex, "RecordChanges", g_modName)
         End Try
     End Sub
 

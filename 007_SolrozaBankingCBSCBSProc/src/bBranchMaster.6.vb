@@ -22,12 +22,12 @@ Partial Public Class bBranchMaster
         Dim functionReturnValue As Integer
         Dim moRunningNumbers As bRunningNumbers = New bRunningNumbers
         Try
-            ' CInt throws if the next running number exceeds the Integer range, and VSTLError
+            ' CInt throws if the next running number exceeds the Integer range, and LANVOVEXError
             ' wraps that failure with this method name.
             functionReturnValue = CInt(moRunningNumbers.NextNumber(RunningNumbersEnum.CorrectionBatchID))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCorrectionBatchId", g_modName)
+            Throw LANVOVEXError(ex, "GetCorrectionBatchId", g_modName)
         End Try
         Return functionReturnValue
 
@@ -49,7 +49,7 @@ Partial Public Class bBranchMaster
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByBrType", g_modName)
+            Throw LANVOVEXError(ex, "GetListByBrType", g_modName)
         End Try
     End Function
 
@@ -177,7 +177,7 @@ Partial Public Class bBranchMaster
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateBCCTTVoucherForNodal", g_modName)
+            Throw LANVOVEXError(ex, "GenerateBCCTTVoucherForNodal", g_modName)
         End Try
 
     End Function
@@ -193,7 +193,7 @@ Partial Public Class bBranchMaster
             Return moDataTable
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFPListerData", g_modName)
+            Throw LANVOVEXError(ex, "GetFPListerData", g_modName)
         End Try
     End Function
 
@@ -203,7 +203,7 @@ Partial Public Class bBranchMaster
             Return objDataLayer.GenDataForBranchDayend(BranchID, UserId, mWorkingDate)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GenDataForBranchDayend", g_modName)
+            Throw LANVOVEXError(ex, "GenDataForBranchDayend", g_modName)
         End Try
     End Function
 

@@ -2042,10 +2042,10 @@ Partial Public Class bBranchMaster
             Exit Function
         Catch ex As Exception
 
-            ' Every exception, including one raised inside FillProperties, is handed to VSTLError
+            ' Every exception, including one raised inside FillProperties, is handed to LANVOVEXError
             ' with the method name and g_modName, and the result is thrown. On failure the caller
             ' gets an exception, never a False return.
-            Throw VSTLError(ex, "GetRecordNew", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordNew", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -2066,7 +2066,7 @@ Partial Public Class bBranchMaster
             Exit Function
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 

@@ -180,7 +180,7 @@ Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bBranchTrnLim
                 IBDebitTransfer = IIf(IsDBNull(.Rows(0).Item("IBDebitTransfer")), 0, .Rows(0).Item("IBDebitTransfer"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -208,7 +208,7 @@ Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bBranchTrnLim
                 .Rows(0).Item("IBDebitTransfer") = IBDebitTransfer
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -230,7 +230,7 @@ Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bBranchTrnLim
             End If
             rdapp = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -279,7 +279,7 @@ Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bBranchTrnLim
                 ADDChangeHistory(CorrectedBranchCode, "BranchTrnLimit", "Code", BranchCode, "New Branch Limit BranchCode " & CurrencyCode, BranchCode, 0, LastCorrectionOpr, LastCorrectionOpr, 1, CorrectedNode, BranchCode, NumCode, Nothing, Nothing, 0)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -372,7 +372,7 @@ Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bBranchTrnLim
                 bizChangeHistory.AddChanges(CorrectedBranchCode, R, "BranchTrnLimit", "IBDebitTransfer", Val(rsMain.Rows(0).Item("IBDebitTransfer").ToString), "Old IBDebitTransfer: " & Val(rsMain.Rows(0).Item("IBDebitTransfer").ToString), IBDebitTransfer, "New IBDebitTransfer: " & IBDebitTransfer, BranchCode, 0, CreationDate, LastCorrectionOpr, LastCorrectionOpr, 1, CorrectedNode, DBNull.Value, BranchCode, numcode, Nothing, Nothing)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
     End Sub
 End Class

@@ -13,7 +13,7 @@ Imports Solroza.Banking.CBS.CBSData
 Public Class bBranchWiseCheques
     Inherits BusinessCommon
     ''' <summary>
-    ''' This name is passed with the method name to VSTLError when wrapping exceptions.
+    ''' This name is passed with the method name to LANVOVEXError when wrapping exceptions.
     ''' </summary>
     Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bBranchWiseCheques"
 
@@ -245,7 +245,7 @@ Public Class bBranchWiseCheques
             FileWithFiller = IIf(IsDBNull(rsTemp.Rows(0).Item("FileWithFiller")), 0, rsTemp.Rows(0).Item("FileWithFiller"))
             ClgAuto = IIf(IsDBNull(rsTemp.Rows(0).Item("ClgAuto")), 0, rsTemp.Rows(0).Item("ClgAuto"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         Finally
             rsTemp = Nothing
         End Try
@@ -277,7 +277,7 @@ Public Class bBranchWiseCheques
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     Public Function GetRecord(ByVal lgAuto As Int32) As Boolean
@@ -290,7 +290,7 @@ Public Class bBranchWiseCheques
             If rsMain.Rows.Count = 0 Then Exit Function Else FillProperties()
             GetRecord = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             dBranchWiseCheques = Nothing
         End Try
@@ -324,7 +324,7 @@ Public Class bBranchWiseCheques
             If blnSuccess = True Then FillProperties()
             InsertUpdateRecord = blnSuccess
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             dBranchWiseCheques = Nothing
         End Try
@@ -335,7 +335,7 @@ Public Class bBranchWiseCheques
             dBranchWiseCheques = New dBranchWiseCheques
             GetListByCity_Dt_Tp = dBranchWiseCheques.GetListByCity_Dt_Tp(lgServiceBr, intCityCode, intClgTp, vrClgDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             dBranchWiseCheques = Nothing
         End Try
@@ -363,7 +363,7 @@ Public Class bBranchWiseCheques
             End If
             IsValidForOperations = blnTemp
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidForOperations", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidForOperations", gModuleName)
         Finally
             objCities = Nothing
             objBrn = Nothing
@@ -463,7 +463,7 @@ Public Class bBranchWiseCheques
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkEntriesOver", gModuleName)
+            Throw LANVOVEXError(ex, "MarkEntriesOver", gModuleName)
         Finally
         End Try
     End Function
@@ -473,7 +473,7 @@ Public Class bBranchWiseCheques
             dBranchWiseCheques = New dBranchWiseCheques
             DeleteRecords = dBranchWiseCheques.DeleteRecords(intCity, vrClgDate, intClgTp, lgServiceBr)
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteRecords", gModuleName)
+            Throw LANVOVEXError(ex, "DeleteRecords", gModuleName)
         Finally
             dBranchWiseCheques = Nothing
         End Try
@@ -545,7 +545,7 @@ Public Class bBranchWiseCheques
             End If
             GenerateGLEntries_FileProcess = blnSuccess
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateGLEntries_FileProcess", gModuleName)
+            Throw LANVOVEXError(ex, "GenerateGLEntries_FileProcess", gModuleName)
         Finally
             objTrn = Nothing
             objCities = Nothing
@@ -561,7 +561,7 @@ Public Class bBranchWiseCheques
             If rsMain.Rows.Count = 0 Then Exit Function Else FillProperties()
             GetRecordToCheckFile_Before_DataGen = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordToCheckFile_Before_DataGen", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordToCheckFile_Before_DataGen", gModuleName)
         Finally
             dBranchWiseCheques = Nothing
         End Try
@@ -576,7 +576,7 @@ Public Class bBranchWiseCheques
             If rsMain.Rows.Count = 0 Then Exit Function Else FillProperties()
             GetRecordToMarkRecd = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordToMarkRecd", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordToMarkRecd", gModuleName)
         Finally
             dBranchWiseCheques = Nothing
         End Try
@@ -599,7 +599,7 @@ Public Class bBranchWiseCheques
             End If
             MarkChequesRecdByBranch = blnSuccess
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkChequesRecdByBranch", gModuleName)
+            Throw LANVOVEXError(ex, "MarkChequesRecdByBranch", gModuleName)
         Finally
             objTrn = Nothing
         End Try
@@ -614,7 +614,7 @@ Public Class bBranchWiseCheques
             dBranchWiseCheques = New dBranchWiseCheques
             MarkAsDespToBrn = dBranchWiseCheques.MarkAsDespToBrn(pServiceBr, pBranchesArr, pFileNameArr, pCityCode, pClgDate, pClgType, pSendOpr, strCityList)
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkAsDespToBrn", gModuleName)
+            Throw LANVOVEXError(ex, "MarkAsDespToBrn", gModuleName)
         Finally
             dBranchWiseCheques = Nothing
         End Try

@@ -122,7 +122,7 @@ Public Class bBrokerMaster
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             dBrokerMaster = Nothing
         End Try
@@ -151,7 +151,7 @@ Public Class bBrokerMaster
             Return dBrokerMaster.InsertUpdateRecord(rsMain)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             dBrokerMaster = Nothing
         End Try
@@ -221,7 +221,7 @@ Public Class bBrokerMaster
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
 
     End Sub
@@ -233,7 +233,7 @@ Public Class bBrokerMaster
             Return dBrokerMaster.GetBrokerList(pBrokerType)
 
         Catch ex As Exception
-            Call VSTLError(ex, "GetBrokerList", gModuleName)
+            Call LANVOVEXError(ex, "GetBrokerList", gModuleName)
 
         Finally
             dBrokerMaster = Nothing

@@ -117,7 +117,7 @@ Public Class bBudget
             Me.EntryTime = GetDateFromDB(dr("EntryTime"))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
 
     End Sub
@@ -142,7 +142,7 @@ Public Class bBudget
             dr("EntryTime") = GetDateForDB(Me.EntryTime)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -159,7 +159,7 @@ Public Class bBudget
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             dDeposit = Nothing
         End Try
@@ -189,7 +189,7 @@ Public Class bBudget
             Return dDelivery.InsertUpdateRecord(rsMain)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             dDelivery = Nothing
         End Try
@@ -201,7 +201,7 @@ Public Class bBudget
             Dim dDelivery As New CBSData.dBudget
             Return dDelivery.GetList(pBranchCode, pFinancialYear)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 End Class

@@ -38,7 +38,7 @@ Public Class bBudgetAccounts
                 BudgetId = IIf(IsDBNull(.Rows(0).Item("BudgetId")), 0, .Rows(0).Item("BudgetId"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -51,7 +51,7 @@ Public Class bBudgetAccounts
                 .Rows(0).Item("AcNo") = IIf(AcNo = 0, DBNull.Value, AcNo)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     Public Function DeleteBudgetAccounts(ByVal iAuto As Integer)
@@ -59,7 +59,7 @@ Public Class bBudgetAccounts
             Dim ObjData As New CBSData.dBudgetAccounts
             Return ObjData.DeleteBudgetAccounts(iAuto)
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteBudgetAccounts", gModuleName)
+            Throw LANVOVEXError(ex, "DeleteBudgetAccounts", gModuleName)
         End Try
     End Function
 
@@ -83,7 +83,7 @@ Public Class bBudgetAccounts
             Status = dataObject.InsertUpdateRecord(rsMain)
             InsertUpdateRecord = Status
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             dataObject = Nothing
         End Try
@@ -95,7 +95,7 @@ Public Class bBudgetAccounts
             objData = New CBSData.dBudgetAccounts
             Return objData.GetAccountList(BalanceSheetType, BudgetId, chkBalance)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAccountList", gModuleName)
+            Throw LANVOVEXError(ex, "GetAccountList", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -107,7 +107,7 @@ Public Class bBudgetAccounts
             objData = New CBSData.dBudgetAccounts
             Return objData.GetList(pAuto)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -127,7 +127,7 @@ Public Class bBudgetAccounts
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             objData = Nothing
         End Try

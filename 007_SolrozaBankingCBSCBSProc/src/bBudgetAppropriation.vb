@@ -278,7 +278,7 @@ Public Class bBudgetAppropriation
                 EntryDate = IIf(IsDBNull(.Rows(0).Item("EntryDate")), DBNull.Value, .Rows(0).Item("EntryDate"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -320,7 +320,7 @@ Public Class bBudgetAppropriation
                 .Rows(0).Item("EntryDate") = IIf(IsNothing(EntryDate), DBNull.Value, EntryDate)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -340,7 +340,7 @@ Public Class bBudgetAppropriation
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
 
         End Try
@@ -363,7 +363,7 @@ Public Class bBudgetAppropriation
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
 
         End Try
@@ -400,7 +400,7 @@ Public Class bBudgetAppropriation
             End If
             Return rSave
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
 
         End Try

@@ -116,7 +116,7 @@ Public Class bBudgetData
             Formula = CStr(IIf(IsDBNull(dr("Formula")), "", dr("Formula")))
             BudgetAmount = CDec(IIf(IsDBNull(dr("BudgetAmount")), 0, dr("BudgetAmount")))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -137,7 +137,7 @@ Public Class bBudgetData
             dr("Formula") = IIf(String.IsNullOrEmpty(Formula), DBNull.Value, Formula)
             dr("BudgetAmount") = IIf(BudgetAmount = 0, DBNull.Value, BudgetAmount)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -156,7 +156,7 @@ Public Class bBudgetData
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
 
         End Try
@@ -180,7 +180,7 @@ Public Class bBudgetData
 
             Return mdBudgetData.InsertUpdateRecord(rsMain)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
 
         End Try
@@ -195,7 +195,7 @@ Public Class bBudgetData
             Dim mdBudgetData As New dBudgetData
             Return mdBudgetData.GetList(pBranchCode, pFinancialYear)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 End Class

@@ -127,7 +127,7 @@ Public Class bBudgetGroupMaster
 
             ' Each IIf turns a database NULL into 0, "" or DBNull. IIf evaluates both
             ' branches, so every column is read either way, and a missing column throws and is
-            ' rethrown through VSTLError.
+            ' rethrown through LANVOVEXError.
             BudgetGroupId = IIf(IsDBNull(rsTemp.Rows(0).Item("BudgetGroupId")), 0, rsTemp.Rows(0).Item("BudgetGroupId"))
             BudgetGroupName = IIf(IsDBNull(rsTemp.Rows(0).Item("BudgetGroupName")), "", rsTemp.Rows(0).Item("BudgetGroupName"))
             BalanceSheetType = IIf(IsDBNull(rsTemp.Rows(0).Item("BalanceSheetType")), 0, rsTemp.Rows(0).Item("BalanceSheetType"))
@@ -143,7 +143,7 @@ Public Class bBudgetGroupMaster
             rsTemp = Nothing
 
         Catch exc As Exception
-            Throw VSTLError(exc, "FillProperties", gModuleName)
+            Throw LANVOVEXError(exc, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -176,7 +176,7 @@ Public Class bBudgetGroupMaster
             rsTemp = Nothing
 
         Catch exc As Exception
-            Throw VSTLError(exc, "FillRs", gModuleName)
+            Throw LANVOVEXError(exc, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -203,7 +203,7 @@ Public Class bBudgetGroupMaster
             End If
 
         Catch exc As Exception
-            Throw VSTLError(exc, "GetRecord", gModuleName)
+            Throw LANVOVEXError(exc, "GetRecord", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -246,7 +246,7 @@ Public Class bBudgetGroupMaster
             InsertUpdateRecord = blnResult
 
         Catch exc As Exception
-            Throw VSTLError(exc, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(exc, "InsertUpdateRecord", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -261,7 +261,7 @@ Public Class bBudgetGroupMaster
             GetList = objData.GetList(pAuto)
 
         Catch exc As Exception
-            Throw VSTLError(exc, "GetList", gModuleName)
+            Throw LANVOVEXError(exc, "GetList", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -277,7 +277,7 @@ Public Class bBudgetGroupMaster
             GetListByMainGroupcode = objData.GetListByMainGroupcode(bytMainGrpCode)
 
         Catch exc As Exception
-            Throw VSTLError(exc, "GetListByMainGroupcode", gModuleName)
+            Throw LANVOVEXError(exc, "GetListByMainGroupcode", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -294,7 +294,7 @@ Public Class bBudgetGroupMaster
             Dim objData As New dBudgetGroupMaster
             DeleteBudgetGroup = objData.DeleteBudgetGroup(iAuto)
         Catch exc As Exception
-            Throw VSTLError(exc, "DeleteBudgetGroup", gModuleName)
+            Throw LANVOVEXError(exc, "DeleteBudgetGroup", gModuleName)
         End Try
     End Function
 
@@ -307,7 +307,7 @@ Public Class bBudgetGroupMaster
             GetNextAutoNo = objData.GetNextAutoNo
 
         Catch exc As Exception
-            Throw VSTLError(exc, "GetList", gModuleName)
+            Throw LANVOVEXError(exc, "GetList", gModuleName)
         Finally
             objData = Nothing
         End Try

@@ -119,7 +119,7 @@ Partial Public Class bBUDGETMAINGROUPMASTER
             rsTemp = Nothing
 
         Catch exc As Exception
-            Throw VSTLError(exc, "FillProperties", gModuleName)
+            Throw LANVOVEXError(exc, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -144,7 +144,7 @@ Partial Public Class bBUDGETMAINGROUPMASTER
             rsTemp = Nothing
 
         Catch exc As Exception
-            Throw VSTLError(exc, "FillRs", gModuleName)
+            Throw LANVOVEXError(exc, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -169,7 +169,7 @@ Partial Public Class bBUDGETMAINGROUPMASTER
             End If
 
         Catch exc As Exception
-            Throw VSTLError(exc, "GetRecord", gModuleName)
+            Throw LANVOVEXError(exc, "GetRecord", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -228,7 +228,7 @@ Partial Public Class bBUDGETMAINGROUPMASTER
             InsertUpdateRecord = blnResult
 
         Catch exc As Exception
-            Throw VSTLError(exc, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(exc, "InsertUpdateRecord", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -243,7 +243,7 @@ Partial Public Class bBUDGETMAINGROUPMASTER
             GetList = objData.GetList(pcode)
 
         Catch exc As Exception
-            Throw VSTLError(exc, "GetList", gModuleName)
+            Throw LANVOVEXError(exc, "GetList", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -259,7 +259,7 @@ Partial Public Class bBUDGETMAINGROUPMASTER
             Dim objData As New dBUDGETMAINGROUPMASTER
             DeleteBudgetGroup = objData.DeleteBudgetGroup(icode)
         Catch exc As Exception
-            Throw VSTLError(exc, "DeleteBudgetGroup", gModuleName)
+            Throw LANVOVEXError(exc, "DeleteBudgetGroup", gModuleName)
         End Try
     End Function
 
@@ -272,7 +272,7 @@ Partial Public Class bBUDGETMAINGROUPMASTER
             GetNextAutoNo = objData.GetNextAutoNo
 
         Catch exc As Exception
-            Throw VSTLError(exc, "GetList", gModuleName)
+            Throw LANVOVEXError(exc, "GetList", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -325,7 +325,7 @@ Partial Public Class bBUDGETMAINGROUPMASTER
             End With
 
         Catch exc As Exception
-            Throw VSTLError(exc, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(exc, "RecordChanges", gModuleName)
         End Try
     End Sub
 

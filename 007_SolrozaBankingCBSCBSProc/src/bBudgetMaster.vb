@@ -110,7 +110,7 @@ Public Class bBudgetMaster
                 EntryDate = IIf(IsDBNull(.Rows(0).Item("EntryDate")), DBNull.Value, .Rows(0).Item("EntryDate"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     Private Sub FillRs()
@@ -130,7 +130,7 @@ Public Class bBudgetMaster
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -148,7 +148,7 @@ Public Class bBudgetMaster
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -178,7 +178,7 @@ Public Class bBudgetMaster
             End If
             InsertUpdateRecord = Status
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             dataObject = Nothing
         End Try
@@ -189,7 +189,7 @@ Public Class bBudgetMaster
             objData = New CBSData.dBudgetMaster
             GetList = objData.GetList(pAuto)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -201,7 +201,7 @@ Public Class bBudgetMaster
             objData = New CBSData.dBudgetMaster
             GetListForBudgetGroup = objData.GetList(BudgetGroupId)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -212,7 +212,7 @@ Public Class bBudgetMaster
             Dim ObjData As New CBSData.dBudgetMaster
             Return ObjData.DeleteBudget(iAuto)
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteBudget", gModuleName)
+            Throw LANVOVEXError(ex, "DeleteBudget", gModuleName)
         End Try
     End Function
 
@@ -222,7 +222,7 @@ Public Class bBudgetMaster
             objData = New CBSData.dBudgetMaster
             GetNextAutoNo = objData.GetNextAutoNo
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             objData = Nothing
         End Try

@@ -9,7 +9,7 @@ Imports Solroza.Banking.CBS.CBSData
 Public Class bBudgetPraposal
     Inherits BusinessCommon
     ''' <summary>
-    ''' Passed to VSTLError along with the method name, so wrapped exceptions show where they came
+    ''' Passed to LANVOVEXError along with the method name, so wrapped exceptions show where they came
     ''' from.
     ''' </summary>
     Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bBudgetPraposal"
@@ -277,7 +277,7 @@ Public Class bBudgetPraposal
                 EntryDate = Iif(IsDbNull(.Rows(0)("EntryDate")), DBNull.Value, .Rows(0)("EntryDate"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -317,7 +317,7 @@ Public Class bBudgetPraposal
                 .Rows(0)("EntryDate") = Iif(IsNothing(EntryDate) = True, DBNull.Value, EntryDate)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -336,7 +336,7 @@ Public Class bBudgetPraposal
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             ' This only drops the local reference, since a new data object is created on each
             ' call.
@@ -361,7 +361,7 @@ Public Class bBudgetPraposal
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForBudget", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordForBudget", gModuleName)
         Finally
             dbBudgetPraposal = Nothing
         End Try
@@ -394,7 +394,7 @@ Public Class bBudgetPraposal
             If InsertUpdateRecord Then
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             dbBudgetPraposal = Nothing
         End Try
@@ -405,7 +405,7 @@ Public Class bBudgetPraposal
             dbBudgetPraposal = New dBudgetPraposal
             GetListForBranch = dbBudgetPraposal.GetListForBranch(BranchId)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             dbBudgetPraposal = Nothing
         End Try
@@ -416,7 +416,7 @@ Public Class bBudgetPraposal
             dbBudgetPraposal = New dBudgetPraposal
             GetNextAutoNo = dbBudgetPraposal.GetNextAutoNo
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             dbBudgetPraposal = Nothing
         End Try
@@ -428,7 +428,7 @@ Public Class bBudgetPraposal
             dbBudgetPraposal = New dBudgetPraposal
             GetBranchListForBudget = dbBudgetPraposal.GetBranchListForBudget(BudgetId)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             dbBudgetPraposal = Nothing
         End Try
@@ -445,7 +445,7 @@ Public Class bBudgetPraposal
             dbBudgetPraposal = New dBudgetPraposal
             GetBudgetViewDate = dbBudgetPraposal.GetBudgetViewData(mBudgetYear, YearStartDate, mBranchCode, mBudgetGroup, AppropriationType)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBudgetViewDate", gModuleName)
+            Throw LANVOVEXError(ex, "GetBudgetViewDate", gModuleName)
         Finally
             dbBudgetPraposal = Nothing
         End Try
@@ -461,7 +461,7 @@ Public Class bBudgetPraposal
             dbBudgetPraposal = New dBudgetPraposal
             Return dbBudgetPraposal.GetBudgetYearlyDate(mBudgetYear, StartDate, EndDate, mBranchcode, mBudgetGroupId)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBudgetViewDate", gModuleName)
+            Throw LANVOVEXError(ex, "GetBudgetViewDate", gModuleName)
         Finally
             dbBudgetPraposal = Nothing
         End Try

@@ -168,7 +168,7 @@ Public Class bBulletinBoard
                 Me.DailyAuto = IIf(IsDBNull(.Rows(0).Item("DailyAuto")), 0, .Rows(0).Item("DailyAuto"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -195,7 +195,7 @@ Public Class bBulletinBoard
                 .Rows(0).Item("DailyAuto") = mvarDailyAuto
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -210,7 +210,7 @@ Public Class bBulletinBoard
             ' default, False.
             If rsMain.Rows.Count Then FillProperties() : Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             objEx = Nothing
         End Try
@@ -237,7 +237,7 @@ Public Class bBulletinBoard
             If iResp Then FillProperties()
             Return iResp
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             objEx = Nothing
         End Try
@@ -249,7 +249,7 @@ Public Class bBulletinBoard
             objEx = New CBSData.dBulletInBoard
             GetCommonMessages = objEx.GetCommonMessages()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCommonMessages", gModuleName)
+            Throw LANVOVEXError(ex, "GetCommonMessages", gModuleName)
         Finally
             objEx = Nothing
         End Try
@@ -263,7 +263,7 @@ Public Class bBulletinBoard
             ' from the LevelID property.
             GetPrivateMessages = objEx.GetPrivateMessages(iBranchCode, iUserID, iNodeID, gPassingLevel(iUserID))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPrivateMessages", gModuleName)
+            Throw LANVOVEXError(ex, "GetPrivateMessages", gModuleName)
         Finally
             objEx = Nothing
         End Try

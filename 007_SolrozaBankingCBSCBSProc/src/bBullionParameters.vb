@@ -129,7 +129,7 @@ Public Class bBullionParameters
             If IsNothing(rsMain) OrElse rsMain.Rows.Count = 0 Then Exit Sub
             FillProperties(rsMain.Rows(0))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -153,7 +153,7 @@ Public Class bBullionParameters
             If dr.IsNull("Node") Then mvarNode = 0 Else mvarNode = dr("Node")
             If dr.IsNull("BranchCode") Then mvarBranchCode = 0 Else mvarBranchCode = dr("BranchCode")
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -163,7 +163,7 @@ Public Class bBullionParameters
             If IsNothing(rsMain) OrElse rsMain.Rows.Count = 0 Then Exit Sub
             FillRs(rsMain.Rows(0))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -180,7 +180,7 @@ Public Class bBullionParameters
             dr("Node") = mvarNode
             dr("BranchCode") = mvarBranchCode
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -201,7 +201,7 @@ Public Class bBullionParameters
 
             GetRecord = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -227,7 +227,7 @@ Public Class bBullionParameters
             InsertUpdateRecord = Me.objData.InsertUpdateRecord(rsMain)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -315,7 +315,7 @@ Public Class bBullionParameters
                 End With
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
     End Sub
 

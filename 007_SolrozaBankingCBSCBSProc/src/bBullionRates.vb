@@ -128,14 +128,14 @@ Public Class bBullionRates
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
 
     End Sub
 
     ''' <summary>
     ''' BullionType, RateDate and Rate are converted without a null check, so a DBNull in any of
-    ''' them throws and is rethrown through VSTLError. The other columns default to Nothing or 0.
+    ''' them throws and is rethrown through LANVOVEXError. The other columns default to Nothing or 0.
     ''' </summary>
     Private Sub FillProperties(ByVal dr As DataRow)
         Try
@@ -188,7 +188,7 @@ Public Class bBullionRates
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
 
     End Sub
@@ -206,7 +206,7 @@ Public Class bBullionRates
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
 
     End Sub
@@ -231,7 +231,7 @@ Public Class bBullionRates
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
 
     End Sub
@@ -263,7 +263,7 @@ Public Class bBullionRates
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
         GetRecord = bytData
     End Function
@@ -290,7 +290,7 @@ Public Class bBullionRates
             bytData = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForDayBegin", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordForDayBegin", gModuleName)
         End Try
         GetRecordForDayBegin = bytData
     End Function
@@ -328,7 +328,7 @@ Public Class bBullionRates
                 ADDChangeHistory(CorrectedBranchCode, "BullionRates", "BullionType", BullionType, "New BullionType Category Date" & BullionType & " " & BooleanCategory & " " & RateDate, BullionType, 0, CorrectedOpr, CorrectedOpr, Enums.EnumClass.ChangeAuth.Authorized, CorrectedNode, BullionType, BooleanCategory, RateDate, Nothing, 0)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
 
     End Function
@@ -402,7 +402,7 @@ Public Class bBullionRates
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
     End Sub
 

@@ -156,7 +156,7 @@ Public Class bBullionStocks
             If IsNothing(rsMain) OrElse rsMain.Rows.Count = 0 Then Exit Sub
             FillProperties(rsMain.Rows(0))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -170,7 +170,7 @@ Public Class bBullionStocks
             If IsNothing(dr) Then Exit Sub
 
             ' Option Strict Off converts these implicitly. A DBNull in a numeric column raises
-            ' InvalidCastException, which is rethrown through VSTLError.
+            ' InvalidCastException, which is rethrown through LANVOVEXError.
             mvarBullionType = dr("BullionType")
             ' The date goes through GetDateFromDB here and through GetDateForDB in FillRs, so
             ' reads and writes use the same pair of helpers.
@@ -184,7 +184,7 @@ Public Class bBullionStocks
             mvarCCuRate = dr("CCuRate")
             mvarCAmount = dr("CAmount")
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -197,7 +197,7 @@ Public Class bBullionStocks
             If IsNothing(rsMain) OrElse rsMain.Rows.Count = 0 Then Exit Sub
             FillRs(rsMain.Rows(0))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -222,7 +222,7 @@ Public Class bBullionStocks
             dr("CCuRate") = mvarCCuRate
             dr("CAmount") = mvarCAmount
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -234,7 +234,7 @@ Public Class bBullionStocks
 
     Public Function GetRecord(ByVal pBullionType As Short, ByVal pValueDate As Date) As Boolean
         ' Returns False and sets ErrorStr to Trn0551 when no row matches. The properties are then
-        ' left as they were, and exceptions are rethrown through VSTLError.
+        ' left as they were, and exceptions are rethrown through LANVOVEXError.
         GetRecord = False
         Try
             rsMain = objData.GetRecord(pBullionType, pValueDate)
@@ -246,7 +246,7 @@ Public Class bBullionStocks
             FillProperties()
             GetRecord = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -265,7 +265,7 @@ Public Class bBullionStocks
             FillProperties()
             GetRecordForDayBegin = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForDayBegin", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordForDayBegin", gModuleName)
         End Try
     End Function
 
@@ -310,7 +310,7 @@ Public Class bBullionStocks
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -326,7 +326,7 @@ Public Class bBullionStocks
         Try
             IsBullionStockExists = objData.IsBullionStockExists(pBullionType)
         Catch ex As Exception
-            Throw VSTLError(ex, "IsBullionStockExists", gModuleName)
+            Throw LANVOVEXError(ex, "IsBullionStockExists", gModuleName)
         End Try
     End Function
 
@@ -342,7 +342,7 @@ Public Class bBullionStocks
             Dim oChange As New bChangeHistory
             ' Each test compares the value stored in row 0 before the edit with the current
             ' property. A table with no rows makes Rows(0) throw, and that error is rethrown
-            ' through VSTLError.
+            ' through LANVOVEXError.
             If GetIntegerValue(rsMain.Rows(0).Item("BullionType")) <> BullionType Then
                 bDataChanged = True
                 oChange.AddChanges(CorrectedBranchCode, iBatchID, "BullionStocks", "BullionType", CStr(GetIntegerValue(rsMain.Rows(0).Item("BullionType"))) _
@@ -492,7 +492,7 @@ Public Class bBullionStocks
                                     , CorrectedOpr, 1, CShort(CorrectedNode), ValueDate, BullionType, 0, Nothing, Nothing)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
     End Sub
 End Class

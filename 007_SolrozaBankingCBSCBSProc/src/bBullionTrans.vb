@@ -197,7 +197,7 @@ Public Class bBullionTrans : Inherits BusinessCommon
                 Type = IIf(IsDBNull(.Rows(0)("Type")), 0, .Rows(0)("Type"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -230,7 +230,7 @@ Public Class bBullionTrans : Inherits BusinessCommon
                 .Rows(0)("EntryDate") = EntryDate
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -251,7 +251,7 @@ Public Class bBullionTrans : Inherits BusinessCommon
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             rsTemp = Nothing
         End Try
@@ -286,7 +286,7 @@ Public Class bBullionTrans : Inherits BusinessCommon
             ' rules again.
             FillProperties()
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             rsTemp = Nothing
         End Try
@@ -300,7 +300,7 @@ Public Class bBullionTrans : Inherits BusinessCommon
             rsTemp = New dBullionTrans
             GetStockValue = rsTemp.GetStockValue(pDPID, pClientId, pType)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 End Class

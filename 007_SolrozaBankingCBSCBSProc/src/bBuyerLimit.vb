@@ -262,7 +262,7 @@ Public Class bBuyerLimit
 
     ''' <summary>
     ''' Maps row 0 of rsMain onto the properties, turning DBNull into 0, "" or Nothing. rsMain
-    ''' must hold at least one row, otherwise the failure is rethrown through VSTLError.
+    ''' must hold at least one row, otherwise the failure is rethrown through LANVOVEXError.
     ''' </summary>
     Private Sub FillProperties()
         Try
@@ -294,7 +294,7 @@ Public Class bBuyerLimit
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -339,7 +339,7 @@ Public Class bBuyerLimit
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -370,7 +370,7 @@ Public Class bBuyerLimit
             GetRecord = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             obj = Nothing
         End Try
@@ -382,7 +382,7 @@ Public Class bBuyerLimit
         Try
             GetUnAuthorisedList = dbOBj.GetUnAuthorisedList(lngBranchId, pSpr)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedList", gModuleName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedList", gModuleName)
         Finally
             dbOBj = Nothing
         End Try
@@ -417,7 +417,7 @@ Public Class bBuyerLimit
                 Me.strError = GetBusinessMessage(BusinessResource.CommonResource, "Msg0028") & "|"
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "Pass", gModuleName)
+            Throw LANVOVEXError(ex, "Pass", gModuleName)
         End Try
     End Function
 
@@ -438,7 +438,7 @@ Public Class bBuyerLimit
                 Me.strError = GetBusinessMessage(BusinessResource.CommonResource, "Msg0028") & "|"
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "Reject", gModuleName)
+            Throw LANVOVEXError(ex, "Reject", gModuleName)
         End Try
     End Function
 
@@ -485,7 +485,7 @@ Public Class bBuyerLimit
             If InsertUpdateRecord = True Then
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             obj = Nothing
         End Try
@@ -500,7 +500,7 @@ Public Class bBuyerLimit
         Try
             GetNextLimitNo = obj.GetNextLimitNo(branchcode, acno, buyerCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextLimitNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetNextLimitNo", gModuleName)
         Finally
             obj = Nothing
         End Try
@@ -513,7 +513,7 @@ Public Class bBuyerLimit
             GetList = obj.GetList(intListOpt)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             obj = Nothing
         End Try
@@ -562,7 +562,7 @@ Public Class bBuyerLimit
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         Finally
             obj = Nothing
             objBuyer = Nothing
@@ -574,7 +574,7 @@ Public Class bBuyerLimit
         Try
             Return objBuyerLimit.ValidateLcDetails(lcNo, lcDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "ValidateLcDetails", gModuleName)
+            Throw LANVOVEXError(ex, "ValidateLcDetails", gModuleName)
         Finally
             objBuyerLimit = Nothing
         End Try

@@ -201,7 +201,7 @@ Public Class bBuyerMaster
         Catch ex As Exception
             ' Every failure is rethrown wrapped with the procedure and module names, never
             ' swallowed.
-            Throw basGen.VSTLError(ex, ProcName, gModuleName)
+            Throw basGen.LANVOVEXError(ex, ProcName, gModuleName)
         End Try
     End Sub
 
@@ -246,7 +246,7 @@ Public Class bBuyerMaster
             End With
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, ProcName, gModuleName)
+            Throw basGen.LANVOVEXError(ex, ProcName, gModuleName)
         End Try
     End Sub
     
@@ -274,7 +274,7 @@ Public Class bBuyerMaster
             End If
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, ProcName, gModuleName)
+            Throw basGen.LANVOVEXError(ex, ProcName, gModuleName)
         Finally
             myData = Nothing
         End Try
@@ -322,7 +322,7 @@ Public Class bBuyerMaster
 
             Return BussRet
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, ProcName, gModuleName)
+            Throw basGen.LANVOVEXError(ex, ProcName, gModuleName)
         Finally
             myData = Nothing
         End Try
@@ -346,7 +346,7 @@ Public Class bBuyerMaster
 
             Return rsMain
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, ProcName, gModuleName)
+            Throw basGen.LANVOVEXError(ex, ProcName, gModuleName)
         Finally
             myData = Nothing
         End Try
@@ -362,7 +362,7 @@ Public Class bBuyerMaster
             rsMain = myData.GetListForBrCode(intListOpt, pBrCode)
             Return rsMain
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, ProcName, gModuleName)
+            Throw basGen.LANVOVEXError(ex, ProcName, gModuleName)
         Finally
             myData = Nothing
         End Try

@@ -13,7 +13,7 @@ Public Class bCFATransactions
     Inherits BusinessCommon
 
     ''' <summary>
-    ''' Passed to VSTLError so a wrapped error names this class as its source.
+    ''' Passed to LANVOVEXError so a wrapped error names this class as its source.
     ''' </summary>
     Private Const gmodulename As String = "Solroza.Banking.CBS.CBSProc.bCFATransactions"
 
@@ -323,7 +323,7 @@ Public Class bCFATransactions
                 LetterDate = IIf(IsDBNull(.Rows(0).Item("LetterDate")), System.DBNull.Value, .Rows(0).Item("LetterDate"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gmodulename)
+            Throw LANVOVEXError(ex, "FillProperties", gmodulename)
         End Try
     End Sub
 
@@ -369,7 +369,7 @@ Public Class bCFATransactions
                 .Rows(0).Item("LetterDate") = LetterDate
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gmodulename)
+            Throw LANVOVEXError(ex, "FillRs", gmodulename)
         End Try
     End Sub
 
@@ -392,14 +392,14 @@ Public Class bCFATransactions
             End If
             Return False
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gmodulename)
+            Throw LANVOVEXError(ex, "GetRecord", gmodulename)
         End Try
     End Function
 
     ''' <summary>
     ''' Saves the current properties. Update mode requires an earlier GetRecord that returned True,
     ''' because FillRs writes to the first row of rsMain and fails when there is none. The error is
-    ''' then rethrown through VSTLError.
+    ''' then rethrown through LANVOVEXError.
     ''' </summary>
     Public Function InsertUpdateRecord(ByRef UpdateMode As DataUpdateEnum) As Boolean
         Dim dCFATransactions As dCFATransactions
@@ -427,7 +427,7 @@ Public Class bCFATransactions
             dCFATransactions = Nothing
             Return m
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gmodulename)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gmodulename)
         End Try
     End Function
 
@@ -442,7 +442,7 @@ Public Class bCFATransactions
             pRsResult = mObjectBCustomerProduct.GetAcNoListByCustNoAndAcType(pCustNo, pAcType, pWorkingDate)
             mObjectBCustomerProduct = Nothing
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetAcNoListByCustNoAndAcType", gmodulename)
+            Throw LANVOVEXError(Ex, "GetAcNoListByCustNoAndAcType", gmodulename)
         End Try
         Return pRsResult
     End Function
@@ -451,7 +451,7 @@ Public Class bCFATransactions
             Dim mObjectBCustomerProduct As New dCFATransactions
             Return mObjectBCustomerProduct.ExecuteSQl(mstrSql)
         Catch Ex As Exception
-            Throw VSTLError(Ex, "ExecuteSQL", gmodulename)
+            Throw LANVOVEXError(Ex, "ExecuteSQL", gmodulename)
         End Try
     End Function
 
@@ -465,7 +465,7 @@ Public Class bCFATransactions
             Dim mObjectBCustomerProduct As New dCFATransactions
             pRsResult = mObjectBCustomerProduct.GetCFARePaymentList(workingDate)
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetCFARePaymentList", gmodulename)
+            Throw LANVOVEXError(Ex, "GetCFARePaymentList", gmodulename)
         End Try
         Return pRsResult
     End Function
@@ -481,7 +481,7 @@ Public Class bCFATransactions
             Dim mObjectBCustomerProduct As New dCFATransactions
             pRsResult = mObjectBCustomerProduct.GetCFARePaymentListForDeletion(workingDate)
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetCFARePaymentListForUpdate", gmodulename)
+            Throw LANVOVEXError(Ex, "GetCFARePaymentListForUpdate", gmodulename)
         End Try
         Return pRsResult
     End Function
@@ -500,7 +500,7 @@ Public Class bCFATransactions
             Return mobjCFATransaction.GetOldAcNo(pAcno)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOldAcNo", gmodulename)
+            Throw LANVOVEXError(ex, "GetOldAcNo", gmodulename)
         Finally
             mobjCFATransaction = Nothing
         End Try

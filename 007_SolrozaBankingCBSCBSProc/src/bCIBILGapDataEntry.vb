@@ -304,7 +304,7 @@ Public Class bCIBILGapDataEntry : Inherits BusinessCommon
     End Property
 
     ''' <summary>
-    ''' Any failure, including an empty table, is rethrown through VSTLError with this method's
+    ''' Any failure, including an empty table, is rethrown through LANVOVEXError with this method's
     ''' name.
     ''' </summary>
     Private Sub FillProperties()
@@ -347,7 +347,7 @@ Public Class bCIBILGapDataEntry : Inherits BusinessCommon
 
             rs = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -404,7 +404,7 @@ Public Class bCIBILGapDataEntry : Inherits BusinessCommon
             rs = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -427,7 +427,7 @@ Public Class bCIBILGapDataEntry : Inherits BusinessCommon
             dmCIBILGapDataEntry = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -473,7 +473,7 @@ Public Class bCIBILGapDataEntry : Inherits BusinessCommon
             dmCIBILGapDataEntry = Nothing
             Return bRec
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -487,7 +487,7 @@ Public Class bCIBILGapDataEntry : Inherits BusinessCommon
 
             GetList = rsList
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         End Try
     End Function
 
@@ -673,7 +673,7 @@ Public Class bCIBILGapDataEntry : Inherits BusinessCommon
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", "bCIBILGapDataEntry")
+            Throw LANVOVEXError(ex, "RecordChanges", "bCIBILGapDataEntry")
         End Try
     End Sub
 
@@ -684,7 +684,7 @@ Public Class bCIBILGapDataEntry : Inherits BusinessCommon
             ' reused even if the save later fails.
             GetCorrectionBatchID = dmRunningNumber.NextNumber(Enums.EnumClass.RunningNumbersEnum.Batches)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCorrectionBatchId", "bCIBILGapDataEntry")
+            Throw LANVOVEXError(ex, "GetCorrectionBatchId", "bCIBILGapDataEntry")
         End Try
     End Function
 
@@ -715,7 +715,7 @@ Public Class bCIBILGapDataEntry : Inherits BusinessCommon
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "PassReject", g_modName)
+            Throw LANVOVEXError(ex, "PassReject", g_modName)
         End Try
     End Function
 

@@ -8,7 +8,7 @@ Public Class bCMSCollAgentCityMap
 
 #Region "Constants"
     ''' <summary>
-    ''' Passed to VSTLError together with the method name in every handler.
+    ''' Passed to LANVOVEXError together with the method name in every handler.
     ''' </summary>
     Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bCMSCollAgentMast"
 #End Region
@@ -190,7 +190,7 @@ Public Class bCMSCollAgentCityMap
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -222,7 +222,7 @@ Public Class bCMSCollAgentCityMap
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -251,7 +251,7 @@ Public Class bCMSCollAgentCityMap
             objdCMSCollAgentMast = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -268,7 +268,7 @@ Public Class bCMSCollAgentCityMap
             Return dtList
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             dtList = Nothing
             objdCMSCollAgentCityMap = Nothing
@@ -313,7 +313,7 @@ Public Class bCMSCollAgentCityMap
             FillProperties()
             objdCMSCollAgentCityMapInsertUpdate = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
 
     End Function
@@ -325,7 +325,7 @@ Public Class bCMSCollAgentCityMap
             AutoNo = objdCMSCollAgentCityMap.GetAutoNo()
 
         Catch ex As Exception
-            Throw VSTLError(ex, "AutoNo", gModuleName)
+            Throw LANVOVEXError(ex, "AutoNo", gModuleName)
         Finally
             objdCMSCollAgentCityMap = Nothing
         End Try
@@ -382,7 +382,7 @@ Public Class bCMSCollAgentCityMap
             End With 'rsMain
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         Finally
             objChangeHistory = Nothing
 
@@ -402,7 +402,7 @@ Public Class bCMSCollAgentCityMap
             Return dtList
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListAuthorised", gModuleName)
+            Throw LANVOVEXError(ex, "GetListAuthorised", gModuleName)
         Finally
             dtList = Nothing
             objdCMSCollAgentCityMap = Nothing
@@ -452,7 +452,7 @@ Public Class bCMSCollAgentCityMap
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "Pass", gModuleName)
+            Throw LANVOVEXError(ex, "Pass", gModuleName)
         End Try
     End Function
 
@@ -498,7 +498,7 @@ Public Class bCMSCollAgentCityMap
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Reject", gModuleName)
+            Throw LANVOVEXError(ex, "Reject", gModuleName)
         End Try
 
     End Function
@@ -537,7 +537,7 @@ Public Class bCMSCollAgentCityMap
                 Next
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "ReverseOldAgentValues", gModuleName)
+            Throw LANVOVEXError(ex, "ReverseOldAgentValues", gModuleName)
         Finally
             objdChangeHistory = Nothing
             dt = Nothing

@@ -199,7 +199,7 @@ Public Class bCMSCollAgentMapping
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             dCMSCollAgentMapping = Nothing
         End Try
@@ -221,7 +221,7 @@ Public Class bCMSCollAgentMapping
             Call FillRs()
             InsertUpdateRecord = dCMSCollAgentMapping.InsertUpdateRecord(rsMain)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             dCMSCollAgentMapping = Nothing
         End Try
@@ -231,7 +231,7 @@ Public Class bCMSCollAgentMapping
             Dim dCMSCollAgentMapping As dCMSCollAgentMapping = New dCMSCollAgentMapping
             GetList = dCMSCollAgentMapping.GetList(pBatchId)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
     Public Function GetNextBatchId() As Integer
@@ -242,7 +242,7 @@ Public Class bCMSCollAgentMapping
             ' The Finally block still runs after Exit Function.
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextBatchId", gModuleName)
+            Throw LANVOVEXError(ex, "GetNextBatchId", gModuleName)
         Finally
             dCMSCollAgentMapping = Nothing
         End Try
@@ -252,7 +252,7 @@ Public Class bCMSCollAgentMapping
             Dim dCMSCollAgentMapping As dCMSCollAgentMapping = New dCMSCollAgentMapping
             GetAgentMappingList = dCMSCollAgentMapping.GetAgentMappingList(pAgentCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAgentMappingList", gModuleName)
+            Throw LANVOVEXError(ex, "GetAgentMappingList", gModuleName)
         End Try
     End Function
     Public Function GetUnAuthoMappingList(ByVal pBranchId As Integer, ByVal pSpr As Integer) As DataTable
@@ -260,7 +260,7 @@ Public Class bCMSCollAgentMapping
             Dim dCMSCollAgentMapping As dCMSCollAgentMapping = New dCMSCollAgentMapping
             GetUnAuthoMappingList = dCMSCollAgentMapping.GetUnAuthoMappingList(pBranchId, pSpr)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthoMappingList", gModuleName)
+            Throw LANVOVEXError(ex, "GetUnAuthoMappingList", gModuleName)
         End Try
     End Function
     Public Function PassMappingBatch(ByVal pBatchId As Integer, ByVal pSpr As Integer, ByVal pAuthoNode As Integer) As Boolean
@@ -296,7 +296,7 @@ Public Class bCMSCollAgentMapping
             End With
             PassMappingBatch = dCMSCollAgentMapping.InsertUpdateRecord(rsTemp)
         Catch ex As Exception
-            Throw VSTLError(ex, "PassMappingBatch", gModuleName)
+            Throw LANVOVEXError(ex, "PassMappingBatch", gModuleName)
         End Try
     End Function
     Public Function RejectMappingBatch(ByVal pBatchId As Integer, ByVal pSpr As Integer, ByVal pAuthoNode As Integer) As Boolean
@@ -329,7 +329,7 @@ Public Class bCMSCollAgentMapping
             End With
             RejectMappingBatch = dCMSCollAgentMapping.InsertUpdateRecord(rsTemp)
         Catch ex As Exception
-            Throw VSTLError(ex, "RejectMappingBatch", gModuleName)
+            Throw LANVOVEXError(ex, "RejectMappingBatch", gModuleName)
         End Try
     End Function
 End Class

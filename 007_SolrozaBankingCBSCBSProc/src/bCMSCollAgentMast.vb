@@ -10,7 +10,7 @@ Public Class bCMSCollAgentMast
     Inherits BusinessCommon
 
     ''' <summary>
-    ''' This name is passed to VSTLError so that wrapped exceptions name this class.
+    ''' This name is passed to LANVOVEXError so that wrapped exceptions name this class.
     ''' </summary>
     Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc." + NameOf(bCMSCollAgentMast)
 
@@ -205,7 +205,7 @@ Public Class bCMSCollAgentMast
                 CorrectionSpr = CInt(IIf(IsDBNull(.Rows(0)("CorrectionSpr")), 0, .Rows(0)("CorrectionSpr")))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 #End Region
@@ -239,7 +239,7 @@ Public Class bCMSCollAgentMast
                 .Rows(0)("CorrectionSpr") = IIf(CorrectionSpr = 0, 0, CorrectionSpr)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -260,7 +260,7 @@ Public Class bCMSCollAgentMast
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             dbData = Nothing
         End Try
@@ -277,7 +277,7 @@ Public Class bCMSCollAgentMast
             dt = objData.GetList
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             dt = Nothing
             objData = Nothing
@@ -319,7 +319,7 @@ Public Class bCMSCollAgentMast
             objData = Nothing
             Return InsertUpdateRecord
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 
         End Try
 
@@ -336,7 +336,7 @@ Public Class bCMSCollAgentMast
         Try
             Return objData.GetAutoNo
         Catch ex As Exception
-            Throw VSTLError(ex, "AutoNo", gModuleName)
+            Throw LANVOVEXError(ex, "AutoNo", gModuleName)
 
         Finally
             objData = Nothing
@@ -388,7 +388,7 @@ Public Class bCMSCollAgentMast
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         Finally
             bRunNo = Nothing
             objHistory = Nothing
@@ -407,7 +407,7 @@ Public Class bCMSCollAgentMast
             dt = objData.GetListAuthorised(pBranchCode, pSpr)
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListAuthorised", gModuleName)
+            Throw LANVOVEXError(ex, "GetListAuthorised", gModuleName)
         Finally
             dt = Nothing
             objData = Nothing
@@ -460,7 +460,7 @@ Public Class bCMSCollAgentMast
                 strError = "Record Not Found|"
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "Pass", gModuleName)
+            Throw LANVOVEXError(ex, "Pass", gModuleName)
         End Try
     End Function
 #End Region
@@ -498,7 +498,7 @@ Public Class bCMSCollAgentMast
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Reject", gModuleName)
+            Throw LANVOVEXError(ex, "Reject", gModuleName)
         End Try
     End Function
 #End Region
@@ -532,7 +532,7 @@ Public Class bCMSCollAgentMast
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ReverseOldAgentValues", gModuleName)
+            Throw LANVOVEXError(ex, "ReverseOldAgentValues", gModuleName)
         Finally
             objTables = Nothing
             objHistory = Nothing

@@ -9,7 +9,7 @@ Public Class bCMSCollectionTrans
     Inherits BusinessCommon
 
     ''' <summary>
-    ''' Passed with the method name to VSTLError, so every rethrown exception names this class and
+    ''' Passed with the method name to LANVOVEXError, so every rethrown exception names this class and
     ''' the method it came from.
     ''' </summary>
     Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bCMSCollectionTrans"
@@ -360,7 +360,7 @@ Public Class bCMSCollectionTrans
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
 
         End Try
 
@@ -373,7 +373,7 @@ Public Class bCMSCollectionTrans
             If IsNothing(dr) Then Exit Sub
 
             ' These eight columns are converted without a null check. A DBNull in any of them
-            ' raises an exception, which is rethrown through VSTLError.
+            ' raises an exception, which is rethrown through LANVOVEXError.
             TrnDate = CDate(dr("TrnDate"))
             BranchCode = CInt(dr("BranchCode"))
             BatchId = CInt(dr("BatchId"))
@@ -412,7 +412,7 @@ Public Class bCMSCollectionTrans
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
 
         End Try
 
@@ -428,7 +428,7 @@ Public Class bCMSCollectionTrans
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
 
         End Try
 
@@ -482,7 +482,7 @@ Public Class bCMSCollectionTrans
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
 
         End Try
 
@@ -509,7 +509,7 @@ Public Class bCMSCollectionTrans
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
 
         End Try
 
@@ -557,7 +557,7 @@ Public Class bCMSCollectionTrans
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 
         End Try
 
@@ -573,7 +573,7 @@ Public Class bCMSCollectionTrans
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
 
         End Try
 
@@ -589,7 +589,7 @@ Public Class bCMSCollectionTrans
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "Delete", gModuleName)
+            Throw LANVOVEXError(ex, "Delete", gModuleName)
 
         End Try
 
@@ -754,7 +754,7 @@ Public Class bCMSCollectionTrans
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "PassRejectBatch", gModuleName)
+            Throw LANVOVEXError(ex, "PassRejectBatch", gModuleName)
 
         End Try
 
@@ -860,7 +860,7 @@ Public Class bCMSCollectionTrans
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "ValidateBatch", gModuleName)
+            Throw LANVOVEXError(ex, "ValidateBatch", gModuleName)
 
         End Try
 
@@ -936,7 +936,7 @@ Public Class bCMSCollectionTrans
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "SaveBatch", gModuleName)
+            Throw LANVOVEXError(ex, "SaveBatch", gModuleName)
 
         Finally
 
@@ -954,7 +954,7 @@ Public Class bCMSCollectionTrans
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetUnAuthorisedEntryList", gModuleName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedEntryList", gModuleName)
 
         End Try
 
@@ -1046,7 +1046,7 @@ Public Class bCMSCollectionTrans
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GenerateCashTransactions", gModuleName)
+            Throw LANVOVEXError(ex, "GenerateCashTransactions", gModuleName)
 
         End Try
 
@@ -1132,7 +1132,7 @@ Public Class bCMSCollectionTrans
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GenerateClearingTransactions", gModuleName)
+            Throw LANVOVEXError(ex, "GenerateClearingTransactions", gModuleName)
 
         Finally
 
@@ -1240,7 +1240,7 @@ Public Class bCMSCollectionTrans
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GenerateTransferTransactions", gModuleName)
+            Throw LANVOVEXError(ex, "GenerateTransferTransactions", gModuleName)
 
         End Try
 
@@ -1255,7 +1255,7 @@ Public Class bCMSCollectionTrans
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GenerateOCCTransactions", gModuleName)
+            Throw LANVOVEXError(ex, "GenerateOCCTransactions", gModuleName)
 
         End Try
 

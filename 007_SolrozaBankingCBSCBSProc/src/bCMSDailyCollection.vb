@@ -321,7 +321,7 @@ Public Class bCMSDailyCollection
             FillProperties(rsMain.Rows(0))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -370,7 +370,7 @@ Public Class bCMSDailyCollection
             If dr.IsNull("PickupPointCode") Then PickupPointCode = 0 Else PickupPointCode = dr("PickupPointCode")
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -387,7 +387,7 @@ Public Class bCMSDailyCollection
             FillRs(rsMain.Rows(0))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -436,7 +436,7 @@ Public Class bCMSDailyCollection
             dr("PickupPointCode") = PickupPointCode
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -459,7 +459,7 @@ Public Class bCMSDailyCollection
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             ds = Nothing
         End Try
@@ -489,7 +489,7 @@ Public Class bCMSDailyCollection
             If InsertUpdateRecord Then Call FillProperties()
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             ds = Nothing
         End Try
@@ -501,7 +501,7 @@ Public Class bCMSDailyCollection
             ds = New Solroza.Banking.CBS.CBSData.dCMSDailyCollection()
             Return ds.GetUnAuthoEntryList(pBranchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthoEntryList", gModuleName)
+            Throw LANVOVEXError(ex, "GetUnAuthoEntryList", gModuleName)
         End Try
     End Function
 
@@ -552,7 +552,7 @@ Public Class bCMSDailyCollection
             If ErrorStr.Trim.Length = 0 Then IsValid = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         End Try
     End Function
 
@@ -577,14 +577,14 @@ Public Class bCMSDailyCollection
             Status = 0
             Authorised = 1
             ' pSpr and pAuthoNode are Integer while the properties are Short, so values above
-            ' 32767 raise an overflow that is rethrown through VSTLError.
+            ' 32767 raise an overflow that is rethrown through LANVOVEXError.
             EntrySpr = pSpr
             EntryAuthoNode = pAuthoNode
             EntryAuthoDate = Date.Now
             Pass = InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Pass", gModuleName)
+            Throw LANVOVEXError(ex, "Pass", gModuleName)
         End Try
     End Function
 
@@ -607,7 +607,7 @@ Public Class bCMSDailyCollection
             Reject = InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Reject", gModuleName)
+            Throw LANVOVEXError(ex, "Reject", gModuleName)
         End Try
     End Function
 

@@ -8,7 +8,7 @@ Imports System.Transactions
 ''' <summary>
 ''' Business layer for one pickup point record. rsMain holds the row, the properties hold the
 ''' working values, and dCMSPickupPointMst reads and writes the table. Every error is passed to
-''' VSTLError with the method name and gModuleName, and the result is thrown.
+''' LANVOVEXError with the method name and gModuleName, and the result is thrown.
 ''' </summary>
 Public Class bCMSPickupPointMst
     Inherits BusinessCommon
@@ -329,7 +329,7 @@ Public Class bCMSPickupPointMst
 
             rsTemp = Nothing
         Catch exp As Exception
-            Throw VSTLError(exp, "FillProperties", gModuleName)
+            Throw LANVOVEXError(exp, "FillProperties", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -373,7 +373,7 @@ Public Class bCMSPickupPointMst
 
             rsTemp = Nothing
         Catch exp As Exception
-            Throw VSTLError(exp, "FillRs", gModuleName)
+            Throw LANVOVEXError(exp, "FillRs", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -398,7 +398,7 @@ Public Class bCMSPickupPointMst
             mObj = Nothing
 
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecord", gModuleName)
+            Throw LANVOVEXError(exp, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function GetList() As DataTable
@@ -409,7 +409,7 @@ Public Class bCMSPickupPointMst
             dt = mObj.GetList
             Return dt
         Catch exp As Exception
-            Throw VSTLError(exp, "GetList", gModuleName)
+            Throw LANVOVEXError(exp, "GetList", gModuleName)
         Finally
             ' The table has already been handed back by Return. Clearing the local here does
             ' not affect what the caller receives.
@@ -451,7 +451,7 @@ Public Class bCMSPickupPointMst
 
             mObj = Nothing
         Catch exp As Exception
-            Throw VSTLError(exp, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(exp, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -462,7 +462,7 @@ Public Class bCMSPickupPointMst
         Try
             AutoNo = mObj.GetAutoNo
         Catch exp As Exception
-            Throw VSTLError(exp, "AutoNo", gModuleName)
+            Throw LANVOVEXError(exp, "AutoNo", gModuleName)
         Finally
             mObj = Nothing
         End Try
@@ -609,7 +609,7 @@ Public Class bCMSPickupPointMst
                 End If
             End With
         Catch exp As Exception
-            Throw VSTLError(exp, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(exp, "RecordChanges", gModuleName)
         Finally
             bRunningNumbers = Nothing
             mObj = Nothing
@@ -626,7 +626,7 @@ Public Class bCMSPickupPointMst
             dt = mObj.GetListAuthorised(pBranchCode, pSpr)
             Return dt
         Catch exp As Exception
-            Throw VSTLError(exp, "GetListAuthorised", gModuleName)
+            Throw LANVOVEXError(exp, "GetListAuthorised", gModuleName)
         Finally
             dt = Nothing
             mObj = Nothing
@@ -677,7 +677,7 @@ Public Class bCMSPickupPointMst
                 strError = "Record Not Found|"
             End If
         Catch exp As Exception
-            Throw VSTLError(exp, "Pass", gModuleName)
+            Throw LANVOVEXError(exp, "Pass", gModuleName)
         End Try
     End Function
     Public Function Reject(ByVal pAgent As Integer, ByRef pSpr As Integer, ByVal pTerminal As Integer, ByVal pCorr As Integer) As Boolean
@@ -715,7 +715,7 @@ Public Class bCMSPickupPointMst
                 strError = GetBusinessMessage(BusinessResource.CommonResource, "Msg0028") & "|"
             End If
         Catch exp As Exception
-            Throw VSTLError(exp, "Reject", gModuleName)
+            Throw LANVOVEXError(exp, "Reject", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -758,7 +758,7 @@ Public Class bCMSPickupPointMst
                 Next
             End If
         Catch exp As Exception
-            Throw VSTLError(exp, "ReverseOldAgentValues", gModuleName)
+            Throw LANVOVEXError(exp, "ReverseOldAgentValues", gModuleName)
         Finally
             mObj = Nothing
             dt = Nothing

@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 
 Imports Solroza.Banking.CBS.Enums.EnumClass
-Imports Solroza.Banking.CBS.Core.BusinessCommon
+Imports Solroza.Banking.CBS.CBSProc.BusinessCommon
 Imports Solroza.Banking.CBS.CBSData
 
 ''' <summary>
@@ -285,7 +285,7 @@ Public Class bCMSRequestMapping
         Catch e As Exception
             ' Every failure is wrapped with the method and module name and rethrown, never turned
             ' into a False return.
-            Throw VSTLError(e, "GetRecord", gModuleName)
+            Throw LANVOVEXError(e, "GetRecord", gModuleName)
         Finally
             dbMain = Nothing
         End Try
@@ -308,7 +308,7 @@ Public Class bCMSRequestMapping
             FillRs()
             InsertUpdateRecord = dbMain.InsertUpdateRecord(rsMain)
         Catch e As Exception
-            Throw VSTLError(e, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(e, "InsertUpdateRecord", gModuleName)
         Finally
             dbMain = Nothing
         End Try
@@ -319,7 +319,7 @@ Public Class bCMSRequestMapping
             dbMain = New dCMSRequestMapping
             GetNextBatchId = dbMain.GetNextBatchId()
         Catch e As Exception
-            Throw VSTLError(e, "GetNextBatchId", gModuleName)
+            Throw LANVOVEXError(e, "GetNextBatchId", gModuleName)
         Finally
             dbMain = Nothing
         End Try
@@ -335,7 +335,7 @@ Public Class bCMSRequestMapping
             Dim dbMain As New dCMSRequestMapping
             PassRejectMappingBatch = dbMain.PassRejectMappingBatch(pAuthType, pBatchId, pSpr, pAuthoNode)
         Catch e As Exception
-            Throw VSTLError(e, "PassRejectMappingBatch", gModuleName)
+            Throw LANVOVEXError(e, "PassRejectMappingBatch", gModuleName)
         End Try
     End Function
 

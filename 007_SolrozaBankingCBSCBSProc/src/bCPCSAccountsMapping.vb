@@ -91,7 +91,7 @@ Public Class bCPCSAccountsMapping
             FillProperties(rsMain.Rows(0))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -123,7 +123,7 @@ Public Class bCPCSAccountsMapping
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -134,7 +134,7 @@ Public Class bCPCSAccountsMapping
             FillRs(rsMain.Rows(0))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -154,7 +154,7 @@ Public Class bCPCSAccountsMapping
             dr("Status") = mvarStatus
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -176,7 +176,7 @@ Public Class bCPCSAccountsMapping
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -198,7 +198,7 @@ Public Class bCPCSAccountsMapping
             InsertUpdateRecord = objData.InsertUpdateRecord(rsMain)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -209,7 +209,7 @@ Public Class bCPCSAccountsMapping
             GetList = objData.GetList
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 
@@ -220,7 +220,7 @@ Public Class bCPCSAccountsMapping
             GetListWithAcNames = objData.GetListWithAcNames
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListWithAcNames", gModuleName)
+            Throw LANVOVEXError(ex, "GetListWithAcNames", gModuleName)
         End Try
     End Function
 

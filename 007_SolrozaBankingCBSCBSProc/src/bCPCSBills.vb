@@ -450,7 +450,7 @@ Public Class bCPCSBills
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -461,7 +461,7 @@ Public Class bCPCSBills
     ''' <summary>
     ''' AutoNo, BranchCode, CPCSAcNo, BillAmount, ChequeNo, MarginPer, MarginAmount and
     ''' PurchaseAmount have no null check. A NULL in any of them makes the conversion throw, and the
-    ''' error is rethrown through VSTLError.
+    ''' error is rethrown through LANVOVEXError.
     ''' </summary>
     Private Sub FillProperties(ByVal dr As System.Data.DataRow)
 
@@ -605,7 +605,7 @@ Public Class bCPCSBills
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
 
     End Sub
@@ -623,7 +623,7 @@ Public Class bCPCSBills
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -755,7 +755,7 @@ Public Class bCPCSBills
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -781,7 +781,7 @@ Public Class bCPCSBills
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -817,7 +817,7 @@ Public Class bCPCSBills
             Return objData.InsertUpdateRecord(rsMain)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
 
     End Function
@@ -831,7 +831,7 @@ Public Class bCPCSBills
         Try
             dt = objData.GetUnAuthoEntryList(pBranchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthoEntryList", gModuleName)
+            Throw LANVOVEXError(ex, "GetUnAuthoEntryList", gModuleName)
         End Try
 
         Return dt
@@ -875,7 +875,7 @@ Public Class bCPCSBills
             AuthoDate = System.DateTime.Now()
             PassEntry = InsertUpdateRecord(DataUpdateEnum.Update)
         Catch ex As Exception
-            Throw VSTLError(ex, "PassEntry", gModuleName)
+            Throw LANVOVEXError(ex, "PassEntry", gModuleName)
         End Try
     End Function
 #End Region
@@ -907,7 +907,7 @@ Public Class bCPCSBills
             AuthoDate = System.DateTime.Now()
             RejectEntry = InsertUpdateRecord(DataUpdateEnum.Update)
         Catch ex As Exception
-            Throw VSTLError(ex, "RejectEntry", gModuleName)
+            Throw LANVOVEXError(ex, "RejectEntry", gModuleName)
         End Try
     End Function
 #End Region
@@ -975,7 +975,7 @@ Public Class bCPCSBills
                 dt = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidEntry", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidEntry", gModuleName)
         Finally
             oCPCSAcs = Nothing
         End Try
@@ -988,7 +988,7 @@ Public Class bCPCSBills
         Try
             dt = objData.GetBillsForPayment(CPCSAcNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBillsForPayment", gModuleName)
+            Throw LANVOVEXError(ex, "GetBillsForPayment", gModuleName)
         End Try
         Return dt
     End Function
@@ -999,7 +999,7 @@ Public Function GetBillsForReceive(CPCSAcNo As Long) As DataTable
     Try
         dt = objData.GetBillsForReceive(CPCSAcNo)
     Catch ex As Exception
-        Throw VSTLError(ex, "GetBillsForReceive", gModuleName)
+        Throw LANVOVEXError(ex, "GetBillsForReceive", gModuleName)
     End Try
     Return dt
 End Function
@@ -1066,7 +1066,7 @@ Public Function GetIntDaysRateAmount(ByVal CPCSAuto As Integer, ByVal ReceiveDat
 
         Return True
     Catch ex As Exception
-        Throw VSTLError(ex, "GetIntDaysRateAmount", gModuleName)
+        Throw LANVOVEXError(ex, "GetIntDaysRateAmount", gModuleName)
     Finally
         oCPCSPara = Nothing
         oBill = Nothing
@@ -1095,7 +1095,7 @@ End Function
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForPayment", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordForPayment", gModuleName)
         End Try
     End Function
 

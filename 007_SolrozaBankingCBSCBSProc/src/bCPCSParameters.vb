@@ -203,7 +203,7 @@ Public Class bCPCSParameters : Inherits BusinessCommon
             If IsNothing(rsMain) OrElse rsMain.Rows.Count = 0 Then Exit Sub
             FillProperties(rsMain.Rows(0))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -214,7 +214,7 @@ Public Class bCPCSParameters : Inherits BusinessCommon
         Try
             If IsNothing(dr) Then Exit Sub
             ' AcType is not null-checked, so a DBNull key fails here and is rethrown through
-            ' VSTLError.
+            ' LANVOVEXError.
             mvarAcType = dr("AcType")
             mvarCurrencyCode = dr("CurrencyCode").ToString
             ' Null numeric columns load as 0. FillRs writes every column back, so a saved record
@@ -293,7 +293,7 @@ Public Class bCPCSParameters : Inherits BusinessCommon
                 mvarStatus = dr("Status")
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -305,7 +305,7 @@ Public Class bCPCSParameters : Inherits BusinessCommon
             If IsNothing(rsMain) OrElse rsMain.Rows.Count = 0 Then Exit Sub
             FillRs(rsMain.Rows(0))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -333,7 +333,7 @@ Public Class bCPCSParameters : Inherits BusinessCommon
             dr("Opr") = mvarOpr
             dr("Status") = mvarStatus
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     '***
@@ -364,7 +364,7 @@ Public Class bCPCSParameters : Inherits BusinessCommon
             blnGetRecord = True
             Return blnGetRecord
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -391,7 +391,7 @@ Public Class bCPCSParameters : Inherits BusinessCommon
             FillRs() ' Fill Recorset from Properties
             Return objData.InsertUpdateRecord(rsMain)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -403,7 +403,7 @@ Public Class bCPCSParameters : Inherits BusinessCommon
         Try
             GetList = objData.GetList()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 End Class

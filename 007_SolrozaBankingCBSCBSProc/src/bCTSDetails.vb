@@ -424,7 +424,7 @@ Public Class bCTSDetails
         Catch ex As Exception
             ' Errors are wrapped with the method and module name and rethrown, so callers see a
             ' failure rather than a False result.
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     '----------------------------------------------------------------------------
@@ -490,7 +490,7 @@ Public Class bCTSDetails
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     '----------------------------------------------------------------------------
@@ -510,7 +510,7 @@ Public Class bCTSDetails
                 GetRecordByAuto = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByAuto", gModuleName)
         Finally
             clsMain = Nothing
         End Try
@@ -551,7 +551,7 @@ Public Class bCTSDetails
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             clsMain = Nothing
         End Try
@@ -571,7 +571,7 @@ Public Class bCTSDetails
                 GetRecordBySlipBooingAuto = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordBySlipBooingAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordBySlipBooingAuto", gModuleName)
         Finally
             clsMain = Nothing
         End Try

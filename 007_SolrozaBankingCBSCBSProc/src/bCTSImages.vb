@@ -148,7 +148,7 @@ Public Class bCTSImages
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -176,7 +176,7 @@ Public Class bCTSImages
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -201,7 +201,7 @@ Public Class bCTSImages
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByAuto", gModuleName)
         Finally
             vData = Nothing
         End Try
@@ -243,7 +243,7 @@ Public Class bCTSImages
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 
         Finally
             vData = Nothing

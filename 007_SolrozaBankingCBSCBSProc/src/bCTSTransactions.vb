@@ -8,7 +8,7 @@ Public Class bCTSTransactions
     Inherits BusinessCommon
 
     ''' <summary>
-    ''' Passed to VSTLError together with the method name so wrapped errors show where they arose.
+    ''' Passed to LANVOVEXError together with the method name so wrapped errors show where they arose.
     ''' </summary>
     Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bCTSTransactions"
 
@@ -368,7 +368,7 @@ Public Class bCTSTransactions
         Try
             mTb = rsMain
             ' Only the first row of rsMain is read, so the table must hold at least one row. With
-            ' none, Rows(0) throws and the error is wrapped by VSTLError. IIf evaluates both
+            ' none, Rows(0) throws and the error is wrapped by LANVOVEXError. IIf evaluates both
             ' branches, but that is harmless here because reading a null column does not throw.
             ' The DBNull value is never converted because the 0 branch is chosen.
             mvarAuto = IIf(IsDBNull(mTb.Rows(0)("Auto")), 0, mTb.Rows(0)("Auto"))
@@ -410,7 +410,7 @@ Public Class bCTSTransactions
             mvarRefDate = GetDateFromDB(mTb.Rows(0)("RefDate"))
             mvarRemarks = IIf(IsDBNull(mTb.Rows(0)("Remarks")), "", mTb.Rows(0)("Remarks"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -458,7 +458,7 @@ Public Class bCTSTransactions
             mTb.Rows(0)("RefDate") = GetDateForDB(mvarRefDate)
             mTb.Rows(0)("Remarks") = IIf(mvarRemarks = "", DBNull.Value, mvarRemarks)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -484,7 +484,7 @@ Public Class bCTSTransactions
 
             Return mRetValue
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByAuto", gModuleName)
         Finally
             db = Nothing
         End Try
@@ -525,7 +525,7 @@ Public Class bCTSTransactions
             FillProperties()
             Return retvalue
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             db = Nothing
         End Try
@@ -541,7 +541,7 @@ Public Class bCTSTransactions
 
             Return db.IsFileIdDuplicate(pFileId)
         Catch ex As Exception
-            Throw VSTLError(ex, "IsFileIdDuplicate", gModuleName)
+            Throw LANVOVEXError(ex, "IsFileIdDuplicate", gModuleName)
         End Try
     End Function
 

@@ -95,7 +95,7 @@ Public Class bCalender
                 HolidayType = IIf(IsDBNull(.Rows(0).Item("HolidayType")), 0, .Rows(0).Item("HolidayType"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -114,7 +114,7 @@ Public Class bCalender
                 .Rows(0).Item("HolidayType") = HolidayType
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -136,7 +136,7 @@ Public Class bCalender
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             UserDt = Nothing
         End Try
@@ -189,7 +189,7 @@ Public Class bCalender
             dtCal = Nothing
             InsertUpdateRecord = bOp
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -252,7 +252,7 @@ Public Class bCalender
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkHolidays", gModuleName)
+            Throw LANVOVEXError(ex, "MarkHolidays", gModuleName)
         Finally
             cBranchMaster = Nothing
         End Try
@@ -278,7 +278,7 @@ Public Class bCalender
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         Finally
             dtCalender = Nothing
         End Try
@@ -295,7 +295,7 @@ Public Class bCalender
                 GetRecordByHolidayDate = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByHolidayDate", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByHolidayDate", gModuleName)
         Finally
             dtcalender = Nothing
         End Try
@@ -361,7 +361,7 @@ Public Class bCalender
             End If
             MarkWeeklyOff = bOp
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkWeeklyOff", gModuleName)
+            Throw LANVOVEXError(ex, "MarkWeeklyOff", gModuleName)
         Finally
             dtCalender = Nothing
         End Try
@@ -465,7 +465,7 @@ Public Class bCalender
             End If
             MarkWeeklyOffInMutlipleBranchs = bOp
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkWeeklyOff", gModuleName)
+            Throw LANVOVEXError(ex, "MarkWeeklyOff", gModuleName)
         Finally
             dtCalender = Nothing
         End Try
@@ -507,7 +507,7 @@ Public Class bCalender
             Next
             GetWeeklyOff = strWeekDays
         Catch ex As Exception
-            Throw VSTLError(ex, "GetWeeklyOff", gModuleName)
+            Throw LANVOVEXError(ex, "GetWeeklyOff", gModuleName)
         Finally
             dtCalender = Nothing
         End Try
@@ -521,7 +521,7 @@ Public Class bCalender
 			' Both dates go through CDate, so a value that is not a date throws before any update.
 			Return dtcalender.UpdateHolidayDate(pstrBranchIds, CDate(pOldHolidayDate), CDate(pNewHolidayDate))
 		Catch ex As Exception
-            Throw VSTLError(ex, "UpdateHolidayDate", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateHolidayDate", gModuleName)
         Finally
             dtcalender = Nothing
         End Try
@@ -533,7 +533,7 @@ Public Class bCalender
 			' CDate throws on a value that is not a date, before anything is deleted.
 			DeleteHoliday = dtcalender.DeleteHoliday(pstrBranchIds, CDate(pHolidayDate))
 		Catch ex As Exception
-            Throw VSTLError(ex, "DeleteHoliday", gModuleName)
+            Throw LANVOVEXError(ex, "DeleteHoliday", gModuleName)
         Finally
             dtcalender = Nothing
         End Try
@@ -547,7 +547,7 @@ Public Class bCalender
             GetCorrectionBatchID = obj.NextNumber(Enums.EnumClass.RunningNumbersEnum.EditBatchID)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCorrectionBatchId", gModuleName)
+            Throw LANVOVEXError(ex, "GetCorrectionBatchId", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -600,7 +600,7 @@ Public Class bCalender
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
     End Sub
 End Class

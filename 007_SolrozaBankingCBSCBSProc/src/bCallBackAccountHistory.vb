@@ -178,7 +178,7 @@ Public Class bCallBackAccountHistory
                 UnMarkNode = IIf(IsDBNull(.Rows(0).Item("UnMarkNode")), 0, .Rows(0).Item("UnMarkNode"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -205,7 +205,7 @@ Public Class bCallBackAccountHistory
                 .Rows(0).Item("UnMarkNode") = IIf(UnMarkNode = 0, System.DBNull.Value, UnMarkNode)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -224,7 +224,7 @@ Public Class bCallBackAccountHistory
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             ds = Nothing
         End Try
@@ -270,7 +270,7 @@ Public Class bCallBackAccountHistory
             InsertUpdateRecord = ds.InsertUpdateRecord(rsMain)
             If InsertUpdateRecord = True Then FillProperties()
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             ds = Nothing
         End Try
@@ -282,7 +282,7 @@ Public Class bCallBackAccountHistory
             ds = New dCallBackAccountHistory
             GetListToUnMarkAccount = ds.GetListToUnMarkAccount(pBranchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToUnMarkAccount", gModuleName)
+            Throw LANVOVEXError(ex, "GetListToUnMarkAccount", gModuleName)
         Finally
             ds = Nothing
         End Try
@@ -342,7 +342,7 @@ Public Class bCallBackAccountHistory
             PassReject = blnRetVal
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PassReject", gModuleName)
+            Throw LANVOVEXError(ex, "PassReject", gModuleName)
         Finally
             ds = Nothing
         End Try
@@ -393,7 +393,7 @@ Public Class bCallBackAccountHistory
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         Finally
             obj = Nothing
             ds = Nothing

@@ -290,7 +290,7 @@ Partial Public Class bCallerWorkDetail
                 AcNo = IIf(IsDBNull(.Rows(0)("AcNo")), 0, .Rows(0)("AcNo")) 'numeric(13)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
 
     End Sub
@@ -344,7 +344,7 @@ Partial Public Class bCallerWorkDetail
                 .Rows(0)("AcNo") = AcNo 'numeric(13)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
 
     End Sub
@@ -367,7 +367,7 @@ Partial Public Class bCallerWorkDetail
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -396,7 +396,7 @@ Partial Public Class bCallerWorkDetail
             objData = Nothing
             Return b
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 
         End Try
     End Function

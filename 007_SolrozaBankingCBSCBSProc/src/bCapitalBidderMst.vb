@@ -46,7 +46,7 @@ Public Class bCapitalBidderMst
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "AutoNo", g_modName)
+            Throw LANVOVEXError(ex, "AutoNo", g_modName)
         End Try
     End Sub
 
@@ -62,7 +62,7 @@ Public Class bCapitalBidderMst
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "AutoNo", g_modName)
+            Throw LANVOVEXError(ex, "AutoNo", g_modName)
         End Try
     End Sub
 
@@ -104,7 +104,7 @@ Public Class bCapitalBidderMst
             dsMisc = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -143,7 +143,7 @@ Public Class bCapitalBidderMst
 
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", g_modName)
+            Throw LANVOVEXError(ex, "RecordChanges", g_modName)
         End Try
 
     End Sub
@@ -170,7 +170,7 @@ Public Class bCapitalBidderMst
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 

@@ -202,7 +202,7 @@ Partial Public Class bCapitalNoteBidRec
 
     ''' <summary>
     ''' Copies the first row of rsMain into the properties. If rsMain has no rows, Rows(0) throws
-    ''' and the error is rethrown through VSTLError.
+    ''' and the error is rethrown through LANVOVEXError.
     ''' </summary>
     Private Sub FillProperties()
         Dim rsTemp As DataRow
@@ -237,7 +237,7 @@ Partial Public Class bCapitalNoteBidRec
             End With
 
         Catch exc As Exception
-            Throw VSTLError(exc, "FillProperties", gModuleName)
+            Throw LANVOVEXError(exc, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -275,7 +275,7 @@ Partial Public Class bCapitalNoteBidRec
             End With
 
         Catch exc As Exception
-            Throw VSTLError(exc, "FillRs", gModuleName)
+            Throw LANVOVEXError(exc, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -328,7 +328,7 @@ Partial Public Class bCapitalNoteBidRec
             InsertUpdateRecord = miRecStatus
 
         Catch exc As Exception
-            Throw VSTLError(exc, _
+            Throw LANVOVEXError(exc, _
             "InsertUpdateRecord", _
             gModuleName)
         End Try
@@ -351,7 +351,7 @@ Partial Public Class bCapitalNoteBidRec
             End If
 
         Catch exc As Exception
-            Throw VSTLError(exc, _
+            Throw LANVOVEXError(exc, _
             "GetRecord", _
             gModuleName)
         End Try
@@ -368,7 +368,7 @@ Partial Public Class bCapitalNoteBidRec
             GetCapitalNoteBids = myData.GetCapitalNoteBids(CapitalNoteCode)
             myData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCapitalNoteBids", gModuleName)
+            Throw LANVOVEXError(ex, "GetCapitalNoteBids", gModuleName)
         End Try
    End Function
 
@@ -382,7 +382,7 @@ Partial Public Class bCapitalNoteBidRec
             GetAllCapitalNoteBids = myData.GetAllCapitalNoteBids(CapitalNoteCode)
             myData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAllCapitalNoteBids", gModuleName)
+            Throw LANVOVEXError(ex, "GetAllCapitalNoteBids", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -396,7 +396,7 @@ Partial Public Class bCapitalNoteBidRec
             IsFormNoDuplicate = myData.IsFormNoDuplicate(FormNo, OldFormNo)
             myData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "IsFormNoDuplicate", gModuleName)
+            Throw LANVOVEXError(ex, "IsFormNoDuplicate", gModuleName)
         End Try
         Return IsFormNoDuplicate
     End Function

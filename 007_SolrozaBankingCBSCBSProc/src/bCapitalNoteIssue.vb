@@ -138,7 +138,7 @@ Public Class bCapitalNoteIssue
                 IsExpired = CInt(IIf(IsDBNull(.Item("IsExpired")) = True, 0, .Item("IsExpired")))
             End With
         Catch insException As Exception
-            Throw VSTLError(insException, "FillProperties", gModuleName)
+            Throw LANVOVEXError(insException, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -164,7 +164,7 @@ Public Class bCapitalNoteIssue
                 .Item("IsExpired") = IIf(IsExpired = 0, 0, IsExpired)
             End With
         Catch insException As Exception
-            Throw VSTLError(insException, "AutoNo", gModuleName)
+            Throw LANVOVEXError(insException, "AutoNo", gModuleName)
         End Try
     End Sub
     Public Function InsertUpdateRecord(ByRef UpdateMode As Enums.EnumClass.DataUpdateEnum) As Boolean
@@ -200,7 +200,7 @@ Public Class bCapitalNoteIssue
             rsUpdate = Nothing
             Return (RetVal)
         Catch insException As Exception
-            Throw VSTLError(insException, "AutoNo", gModuleName)
+            Throw LANVOVEXError(insException, "AutoNo", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -300,7 +300,7 @@ Public Class bCapitalNoteIssue
                 ObjHistory.AddChanges(9999, mAuto, "CapitalNoteIssue", "IsExpired", CStr(mIsExpired), "Old IsExpired: " & CStr(mIsExpired), CStr(IsExpired), "New IsExpired: " & CStr(IsExpired), 0, 0, mWorkingDate, OperatorId, OperatorId, 1, CShort(NodeId), DBNull.Value, mAutoBid, 0, 0, Nothing)
             End If
         Catch insException As Exception
-            Throw VSTLError(insException, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(insException, "RecordChanges", gModuleName)
         End Try
     End Sub
 
@@ -455,7 +455,7 @@ Public Class bCapitalNoteIssue
                 End If
             Next
         Catch insException As Exception
-            Throw VSTLError(insException, "SelectBids", gModuleName)
+            Throw LANVOVEXError(insException, "SelectBids", gModuleName)
         End Try
         Return RetTable
     End Function
@@ -783,7 +783,7 @@ Public Class bCapitalNoteIssue
             TCapitalNoteIssue = Nothing
         Catch insException As Exception
             RetVal = False
-            Throw VSTLError(insException, "GenerateCapitalNoteBidds", gModuleName)
+            Throw LANVOVEXError(insException, "GenerateCapitalNoteBidds", gModuleName)
         End Try
         Return RetVal
 
@@ -806,7 +806,7 @@ Public Class bCapitalNoteIssue
                 Return True
             End If
         Catch insException As Exception
-            Throw VSTLError(insException, "GetRecord", gModuleName)
+            Throw LANVOVEXError(insException, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -824,7 +824,7 @@ Public Class bCapitalNoteIssue
 
             rsGet = Nothing
         Catch insException As Exception
-            Throw VSTLError(insException, "GetCapitalNotes", gModuleName)
+            Throw LANVOVEXError(insException, "GetCapitalNotes", gModuleName)
         End Try
     End Function
 
@@ -842,7 +842,7 @@ Public Class bCapitalNoteIssue
 
             rsGet = Nothing
         Catch insException As Exception
-            Throw VSTLError(insException, "GetCapitalNotes", gModuleName)
+            Throw LANVOVEXError(insException, "GetCapitalNotes", gModuleName)
         End Try
     End Function
 

@@ -516,7 +516,7 @@ Partial Public Class bCardLogTrnDetailFile
       If IsNothing(rsMain) OrElse rsMain.Rows.Count = 0 Then Exit Sub
       FillProperties(rsMain.Rows(0))
     Catch ex As Exception
-      Throw VSTLError(ex, "FillProperties", gModuleName)
+      Throw LANVOVEXError(ex, "FillProperties", gModuleName)
     End Try
   End Sub
 
@@ -673,7 +673,7 @@ Partial Public Class bCardLogTrnDetailFile
         mvarAcct_ID_3 = dr("Acct_ID_3")
       End If
     Catch ex As Exception
-      Throw VSTLError(ex, "FillProperties", gModuleName)
+      Throw LANVOVEXError(ex, "FillProperties", gModuleName)
     End Try
   End Sub
 
@@ -686,7 +686,7 @@ Partial Public Class bCardLogTrnDetailFile
       If IsNothing(rsMain) OrElse rsMain.Rows.Count = 0 Then Exit Sub
       FillRs(rsMain.Rows(0))
     Catch ex As Exception
-      Throw VSTLError(ex, "FillRs", gModuleName)
+      Throw LANVOVEXError(ex, "FillRs", gModuleName)
     End Try
   End Sub
 
@@ -745,7 +745,7 @@ Partial Public Class bCardLogTrnDetailFile
       dr("Acct_Type_3") = mvarAcct_Type_3
       dr("Acct_ID_3") = mvarAcct_ID_3
     Catch ex As Exception
-      Throw VSTLError(ex, "FillRs", gModuleName)
+      Throw LANVOVEXError(ex, "FillRs", gModuleName)
     End Try
   End Sub
 
@@ -763,7 +763,7 @@ Partial Public Class bCardLogTrnDetailFile
       FillProperties()
       Return True
     Catch ex As Exception
-      Throw VSTLError(ex, "GetRecord", gModuleName)
+      Throw LANVOVEXError(ex, "GetRecord", gModuleName)
     End Try
   End Function
 
@@ -792,7 +792,7 @@ Partial Public Class bCardLogTrnDetailFile
       ' holds once the data layer has written it. On failure they keep the values the caller set.
       If InsertUpdateRecord = True Then FillProperties()
     Catch ex As Exception
-      Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+      Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
     End Try
   End Function
 
@@ -804,7 +804,7 @@ Partial Public Class bCardLogTrnDetailFile
     Try
       GetList = objDB.GetList(pHeaderAutoNo)
     Catch ex As Exception
-      Throw VSTLError(ex, "GetList", gModuleName)
+      Throw LANVOVEXError(ex, "GetList", gModuleName)
     End Try
   End Function
 End Class

@@ -82,7 +82,7 @@ Public Class bCardLogTrnHeaderFile
             If IsNothing(rsMain) OrElse rsMain.Rows.Count = 0 Then Exit Sub
             FillProperties(rsMain.Rows(0))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     Private Sub FillProperties(ByVal dr As DataRow)
@@ -111,7 +111,7 @@ Public Class bCardLogTrnHeaderFile
                 mvarTotalAmountReversed = CDec(dr.Item("TotalAmountReversed"))
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     Private Sub FillRs()
@@ -119,7 +119,7 @@ Public Class bCardLogTrnHeaderFile
             If IsNothing(rsMain) OrElse rsMain.Rows.Count = 0 Then Exit Sub
             FillRs(rsMain.Rows(0))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     Private Sub FillRs(ByVal dr As DataRow)
@@ -132,7 +132,7 @@ Public Class bCardLogTrnHeaderFile
             dr.Item("TotalAmount") = CDec(mvarTotalAmount)
             dr.Item("TotalAmountReversed") = CDec(mvarTotalAmountReversed)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     Public Function GetRecord(ByVal pAutoNo As Integer) As Boolean
@@ -145,7 +145,7 @@ Public Class bCardLogTrnHeaderFile
             FillProperties()
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByVal UpdateMode As DataUpdateEnum) As Boolean
@@ -170,7 +170,7 @@ Public Class bCardLogTrnHeaderFile
                 Call FillProperties()
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 End Class

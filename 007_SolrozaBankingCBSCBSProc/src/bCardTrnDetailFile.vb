@@ -367,7 +367,7 @@ Public Class bCardTrnDetailFile
             If IsNothing(rsMain) OrElse rsMain.Rows.Count = 0 Then Exit Sub
             FillProperties(rsMain.Rows(0))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -529,7 +529,7 @@ Public Class bCardTrnDetailFile
                 mvarAuditAuto = CInt(dr.Item("AuditAuto"))
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     Private Sub FillRs()
@@ -537,7 +537,7 @@ Public Class bCardTrnDetailFile
             If IsNothing(rsMain) OrElse rsMain.Rows.Count = 0 Then Exit Sub
             FillRs(rsMain.Rows(0))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     Private Sub FillRs(ByVal dr As DataRow)
@@ -590,12 +590,12 @@ Public Class bCardTrnDetailFile
             dr.Item("ProcessNode") = IIf(mvarProcessNode = 0, DBNull.Value, mvarProcessNode)
             dr.Item("AuditAuto") = IIf(mvarAuditAuto = 0, DBNull.Value, mvarAuditAuto)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     ''' <summary>
     ''' Returns False and sets ErrorStr when no row comes back. ErrorStr is never cleared, so it is
-    ''' only meaningful right after a False result. Exceptions are rethrown through VSTLError with
+    ''' only meaningful right after a False result. Exceptions are rethrown through LANVOVEXError with
     ''' the method and module name.
     ''' </summary>
     Public Function GetRecord(ByVal pAutoNo As Integer) As Boolean
@@ -608,7 +608,7 @@ Public Class bCardTrnDetailFile
             FillProperties()
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -640,7 +640,7 @@ Public Class bCardTrnDetailFile
                 Call FillProperties()
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -651,7 +651,7 @@ Public Class bCardTrnDetailFile
         Try
             GetList = objDB.GetList(pHeaderAutoNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -663,7 +663,7 @@ Public Class bCardTrnDetailFile
         Try
             GetListForVoucherPosting = objDB.GetListForVoucherPosting(pHeaderAutoNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForVoucherPosting", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForVoucherPosting", gModuleName)
         End Try
     End Function
 End Class

@@ -171,7 +171,7 @@ Public Class bCardTrnHeaderFile
             FillProperties(dr)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
 
         End Try
 
@@ -183,7 +183,7 @@ Public Class bCardTrnHeaderFile
             If IsNothing(dr) Then Exit Sub
 
             ' AutoNo through TotalAmount are read without a null check. A DBNull in any of them
-            ' makes the cast throw, and the error is rethrown through VSTLError.
+            ' makes the cast throw, and the error is rethrown through LANVOVEXError.
             mvarAutoNo = CType(dr.Item("AutoNo"), Integer)
             mvarFileLabel = CType(dr.Item("FileLabel"), String)
             mvarSequenceNumber = CType(dr.Item("SequenceNumber"), Integer)
@@ -206,7 +206,7 @@ Public Class bCardTrnHeaderFile
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
 
         End Try
 
@@ -222,7 +222,7 @@ Public Class bCardTrnHeaderFile
             FillRs(dr)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
 
         End Try
 
@@ -252,7 +252,7 @@ Public Class bCardTrnHeaderFile
             dr.Item("FileCategory") = IIf(mvarFileCategory = 0, DBNull.Value, mvarFileCategory)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
 
         End Try
 
@@ -275,7 +275,7 @@ Public Class bCardTrnHeaderFile
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
 
         End Try
 
@@ -302,7 +302,7 @@ Public Class bCardTrnHeaderFile
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 
         End Try
 

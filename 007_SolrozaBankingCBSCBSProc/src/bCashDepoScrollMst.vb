@@ -223,7 +223,7 @@ Public Class bCashDepoScrollMst
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
 
         End Try
 
@@ -256,7 +256,7 @@ Public Class bCashDepoScrollMst
                 .Rows(0).Item("Particulars") = Me.Particulars
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
 
         End Try
 
@@ -281,7 +281,7 @@ Public Class bCashDepoScrollMst
             End If
             objDB = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
 
         End Try
 
@@ -297,7 +297,7 @@ Public Class bCashDepoScrollMst
             GetListForCashierEntry = objDB.GetListForCashierEntry(pBranchCode, pTrnDate, pCurrency)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForCashierEntry", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForCashierEntry", gModuleName)
 
         End Try
     End Function
@@ -331,7 +331,7 @@ Public Class bCashDepoScrollMst
             objDB = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 
         End Try
     End Function
@@ -352,7 +352,7 @@ Public Class bCashDepoScrollMst
             MarkAsPaid = objDB.MarkAsPaid(pScrollNo, pTrnDate, pBranchCode, pDailyAuto, pCashierAuto, pGLAcNo)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkAsPaid", gModuleName)
+            Throw LANVOVEXError(ex, "MarkAsPaid", gModuleName)
 
         End Try
     End Function

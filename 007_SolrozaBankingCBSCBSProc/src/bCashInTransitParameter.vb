@@ -94,7 +94,7 @@ Public Class bCashInTransitParameter : Inherits BusinessCommon
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -125,7 +125,7 @@ Public Class bCashInTransitParameter : Inherits BusinessCommon
 
             InsertUpdateRecord = Result
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -185,7 +185,7 @@ Public Class bCashInTransitParameter : Inherits BusinessCommon
                     Operator_Renamed, 0, 0, 0, DBNull.Value, CurrencyNumCode, 0, 0, Nothing)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", g_modName)
+            Throw LANVOVEXError(ex, "RecordChanges", g_modName)
         End Try
     End Sub
 
@@ -194,7 +194,7 @@ Public Class bCashInTransitParameter : Inherits BusinessCommon
             Dim objCashInTransitParameter As New dCashInTransitParameter
             GetTransactionLimit = objCashInTransitParameter.GetTransactionLimit(pCurrencycode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTransactionLimit", g_modName)
+            Throw LANVOVEXError(ex, "GetTransactionLimit", g_modName)
         End Try
     End Function
 
@@ -203,7 +203,7 @@ Public Class bCashInTransitParameter : Inherits BusinessCommon
             Dim objCashInTransitParameter As New dCashInTransitParameter
             GetInsuranceLimit = objCashInTransitParameter.GetInsuranceLimit(pCurrencycode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetInsuranceLimit", g_modName)
+            Throw LANVOVEXError(ex, "GetInsuranceLimit", g_modName)
         End Try
     End Function
 
@@ -212,7 +212,7 @@ Public Class bCashInTransitParameter : Inherits BusinessCommon
             Dim objCashInTransitParameter As New dCashInTransitParameter
             GetTotalCashTransitForDate = objCashInTransitParameter.GetTotalCashTransitForDate(pCurrencycode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTotalCashTransitForDate", g_modName)
+            Throw LANVOVEXError(ex, "GetTotalCashTransitForDate", g_modName)
         End Try
     End Function
 

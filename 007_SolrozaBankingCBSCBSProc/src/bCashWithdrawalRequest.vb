@@ -174,7 +174,7 @@ Public Class bCashWithdrawalRequest
             With rsMain.Rows(0)
                 Try
                     ' Values convert at run time under Option Strict Off. A value that does not
-                    ' fit the property type throws, and the error is rethrown through VSTLError.
+                    ' fit the property type throws, and the error is rethrown through LANVOVEXError.
                     Auto = IIf(IsDBNull(.Item("Auto")), 0, .Item("Auto"))
                     Branchcode = IIf(IsDBNull(.Item("Branchcode")), 0, .Item("Branchcode"))
                     Trndate = GetDateForDB(.Item("Trndate"))
@@ -191,7 +191,7 @@ Public Class bCashWithdrawalRequest
                     tdbatchnumber = IIf(IsDBNull(.Item("tdbatchnumber")), 0, .Item("tdbatchnumber"))
                     DailyTrndate = GetDateForDB(.Item("DailyTrndate"))
                 Catch ex As Exception
-                    Throw VSTLError(ex, "FillProperties", gModuleName)
+                    Throw LANVOVEXError(ex, "FillProperties", gModuleName)
                 End Try
             End With
         End If
@@ -223,7 +223,7 @@ Public Class bCashWithdrawalRequest
           .Item("DailyTrndate") = GetDateForDB(DailyTrndate)
       End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -242,7 +242,7 @@ Public Class bCashWithdrawalRequest
             FillProperties()
             GetRecord = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -271,11 +271,11 @@ Public Class bCashWithdrawalRequest
                 FillProperties()
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
-    ''' Returns the data layer's list as it comes. Errors are rethrown through VSTLError instead of
+    ''' Returns the data layer's list as it comes. Errors are rethrown through LANVOVEXError instead of
     ''' giving Nothing.
     ''' </summary>
     Public Function GetList() As DataTable
@@ -283,7 +283,7 @@ Public Class bCashWithdrawalRequest
         Try
             GetList = ObjData.GetList()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 

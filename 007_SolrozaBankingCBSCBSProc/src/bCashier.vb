@@ -746,7 +746,7 @@ Public Class bCashier
         Catch ex As Exception
             ' Errors are wrapped with the method and module names and rethrown, so callers never
             ' see a False result caused by an exception.
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             objDCashier = Nothing
         End Try
@@ -1026,7 +1026,7 @@ Public Class bCashier
             End If
         Catch ex As Exception
             ' An exception ends validation here instead of producing an ErrorStr message.
-            Throw VSTLError(ex, "IsValidCashier", g_modName)
+            Throw LANVOVEXError(ex, "IsValidCashier", g_modName)
         Finally
             CashierObj = Nothing
             bParameters = Nothing
@@ -1054,7 +1054,7 @@ Public Class bCashier
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "LiveCashierWindow", g_modName)
+            Throw LANVOVEXError(ex, "LiveCashierWindow", g_modName)
         End Try
     End Function
     Public Function GetTellerLimit(ByVal iBranchId As Integer) As Decimal
@@ -1071,7 +1071,7 @@ Public Class bCashier
         Try
             GetBalanceForAll = objCashier.GetBalanceForAll(lgBranchId)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBalanceForAll", g_modName)
+            Throw LANVOVEXError(ex, "GetBalanceForAll", g_modName)
         Finally
             objCashier = Nothing
         End Try
@@ -1090,7 +1090,7 @@ Public Class bCashier
                 GetCashierNoList = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCashierNoList", g_modName)
+            Throw LANVOVEXError(ex, "GetCashierNoList", g_modName)
         End Try
     End Function
     Public Function GetCashierType(ByVal pTerminalNo As Short) As CashierTypeEnum
@@ -1104,7 +1104,7 @@ Public Class bCashier
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCashierType", g_modName)
+            Throw LANVOVEXError(ex, "GetCashierType", g_modName)
         End Try
     End Function
     Public Function InsertHeadCashier(ByVal pBranchCode As Integer, ByVal pUpdateMode As DataUpdateEnum, ByRef poutFstCashierCode As Integer, ByRef sOutHDCashNos As String) As Boolean
@@ -1150,7 +1150,7 @@ Public Class bCashier
                 InsertHeadCashier = bIsSuccess
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertHeadCashier", g_modName)
+            Throw LANVOVEXError(ex, "InsertHeadCashier", g_modName)
         End Try
     End Function
     Public Function GetRecordByCurrCode(ByVal pBranchId As Integer, ByVal pCurrencyCode As String, ByVal pCashierCode As Integer) As Boolean
@@ -1171,7 +1171,7 @@ Public Class bCashier
             End If
             bBranchMaster = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByCurrCode", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordByCurrCode", g_modName)
         End Try
     End Function
     Private Function isValidOtherCurrencyDeposit(ByVal pBranchCode As Integer, ByVal pTellerCurrency As String) As Boolean
@@ -1207,7 +1207,7 @@ Public Class bCashier
         Catch ex As Exception
             ' Any exception is wrapped with this method and file name and rethrown rather than
             ' returned as False.
-            Throw VSTLError(ex, "isValidOtherCurrencyDeposit", "bcashier.vb")
+            Throw LANVOVEXError(ex, "isValidOtherCurrencyDeposit", "bcashier.vb")
         Finally
             bBranchMaster = Nothing
             bParameters = Nothing
@@ -1219,7 +1219,7 @@ Public Class bCashier
             objDcashier = New dCashier
             GetListByCurruency = objDcashier.GetListByCurruency(pBranchId, pCurrencyCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByCurruency", "bCashier.vb")
+            Throw LANVOVEXError(ex, "GetListByCurruency", "bCashier.vb")
         Finally
             objDcashier = Nothing
         End Try
@@ -1232,7 +1232,7 @@ Public Class bCashier
             objDCasier.ChangeBrCodeForUser(pCode, pBranchId, pTBranchId)
             ChangeBrCodeForUser = True
         Catch ex As Exception
-            Throw VSTLError(ex, "ChangeBrCodeForUser", "bCashier.vb")
+            Throw LANVOVEXError(ex, "ChangeBrCodeForUser", "bCashier.vb")
         Finally
             objDCasier = Nothing
         End Try

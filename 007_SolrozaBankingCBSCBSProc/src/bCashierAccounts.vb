@@ -166,7 +166,7 @@ Public Class bCashierAccounts
                 mvarAuthorised = IIf(IsDBNull(.Rows(0).Item("Authorised")), 0, .Rows(0).Item("Authorised"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -190,7 +190,7 @@ Public Class bCashierAccounts
                 .Rows(0).Item("Authorised") = mvarAuthorised
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -209,7 +209,7 @@ Public Class bCashierAccounts
             End If
             objDCashierAccounts = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -224,7 +224,7 @@ Public Class bCashierAccounts
             End If
             objDCashierAccounts = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAutoNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByAutoNo", gModuleName)
         End Try
     End Function
 
@@ -255,7 +255,7 @@ Public Class bCashierAccounts
             Return blnTempInsertUpdateRecord
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -314,7 +314,7 @@ Public Class bCashierAccounts
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "CashierAccountRecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "CashierAccountRecordChanges", gModuleName)
         End Try
     End Sub
 
@@ -324,7 +324,7 @@ Public Class bCashierAccounts
             GetCorrectionBatchID = CInt(objDRunningNumbers.NextNumber(RunningNumbersEnum.CorrectionBatchId))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCorrectionBatchId", gModuleName)
+            Throw LANVOVEXError(ex, "GetCorrectionBatchId", gModuleName)
         End Try
     End Function
 
@@ -333,7 +333,7 @@ Public Class bCashierAccounts
             Dim objDCashierAccounts As New dCashierAccounts
             CheckRecordForDisplayInUser = objDCashierAccounts.CheckRecordForDisplayInUser(pUserId)
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckRecordForDisplayInUser", gModuleName)
+            Throw LANVOVEXError(ex, "CheckRecordForDisplayInUser", gModuleName)
         End Try
     End Function
 
@@ -342,7 +342,7 @@ Public Class bCashierAccounts
             Dim objDCashierAccounts As New dCashierAccounts
             CheckRecordFromUserCode = objDCashierAccounts.CheckRecordFromUserCode(pUserId)
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckRecordFromUserCode", gModuleName)
+            Throw LANVOVEXError(ex, "CheckRecordFromUserCode", gModuleName)
         End Try
     End Function
 
@@ -379,7 +379,7 @@ Public Class bCashierAccounts
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Pass", gModuleName)
+            Throw LANVOVEXError(ex, "Pass", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -414,7 +414,7 @@ Public Class bCashierAccounts
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Reject", gModuleName)
+            Throw LANVOVEXError(ex, "Reject", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -441,7 +441,7 @@ Public Class bCashierAccounts
                 Next
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "ReverseOldUserValues", gModuleName)
+            Throw LANVOVEXError(ex, "ReverseOldUserValues", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -497,7 +497,7 @@ Public Class bCashierAccounts
                 ' many rows were affected, so zero matching rows still gives True.
                 Return True
             Catch ex As Exception
-                Throw VSTLError(ex, "ChangeBrCodeForUser", "bCashier.vb")
+                Throw LANVOVEXError(ex, "ChangeBrCodeForUser", "bCashier.vb")
             End Try
         Finally
             objDCashierAccounts = Nothing
@@ -509,7 +509,7 @@ Public Class bCashierAccounts
             Dim objDCashierAccounts As New dCashierAccounts
             CheckAcNoForSameBr = objDCashierAccounts.CheckAcNoForSameBr(pBranchCode, pCashierID, pAcno, pCurrencyCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckAcNoForSameBr", "bCashier.vb")
+            Throw LANVOVEXError(ex, "CheckAcNoForSameBr", "bCashier.vb")
         End Try
     End Function
 End Class

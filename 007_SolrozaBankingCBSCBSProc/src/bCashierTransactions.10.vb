@@ -159,7 +159,7 @@ Partial Public Class bCashierTransactions
                 ErrorStr = objDCashSP.ErrorStr
             End If
 
-            Throw VSTLError(ex, "GenerateTransEntries_SP", gModuleName)
+            Throw LANVOVEXError(ex, "GenerateTransEntries_SP", gModuleName)
         End Try
     End Function
     ' Head Cashier Vault Transactions
@@ -303,7 +303,7 @@ Partial Public Class bCashierTransactions
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateVaultTransactions", gModuleName)
+            Throw LANVOVEXError(ex, "GenerateVaultTransactions", gModuleName)
         End Try
         ' Returns False when the vault insert fails or when the teller leg insert fails, and True
         ' when there is no vault code at all.
@@ -342,7 +342,7 @@ Partial Public Class bCashierTransactions
 
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "isGLPLInterBranchAc", gModuleName)
+            Throw LANVOVEXError(ex, "isGLPLInterBranchAc", gModuleName)
         Finally
             ' objGLPL may still be Nothing here if the constructor threw.
             If (objGLPL IsNot Nothing) Then
@@ -385,7 +385,7 @@ Partial Public Class bCashierTransactions
             Return cashflag
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidDenominationsMatch", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidDenominationsMatch", gModuleName)
 
         End Try
     End Function
@@ -509,7 +509,7 @@ Partial Public Class bCashierTransactions
                 ErrorStr = objDCashSP.ErrorStr
             End If
 
-            Throw VSTLError(ex, "GenerateTellerToTellerThru_SP", gModuleName)
+            Throw LANVOVEXError(ex, "GenerateTellerToTellerThru_SP", gModuleName)
         End Try
     End Function
 
@@ -665,7 +665,7 @@ Partial Public Class bCashierTransactions
                 TellerToTellerAck = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "TellerToTellerAck", gModuleName)
+            Throw LANVOVEXError(ex, "TellerToTellerAck", gModuleName)
         Finally
             ' PostDailyTrn is used only inside this call, so it is released here whether or not
             ' the acknowledgement succeeded.
@@ -698,7 +698,7 @@ Partial Public Class bCashierTransactions
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByScrollIdForTellertoTellerRev", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByScrollIdForTellertoTellerRev", gModuleName)
         End Try
     End Function
 
@@ -710,7 +710,7 @@ Partial Public Class bCashierTransactions
         Try
             GetTellerToTellerTrfVoucherData = objDCashierServer.GetTellerToTellerTrfVoucherData(currCode, userId, dailyAuto)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTellerToTellerTrfVoucherData", gModuleName)
+            Throw LANVOVEXError(ex, "GetTellerToTellerTrfVoucherData", gModuleName)
         End Try
     End Function
 
@@ -721,7 +721,7 @@ Partial Public Class bCashierTransactions
         Try
             GetCashierHCRVoucherData = objDCashierServer.GetCashierHCRVoucherData(tellerCurr, OperatorId, dailyAuto)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCashierHCRVoucherData", gModuleName)
+            Throw LANVOVEXError(ex, "GetCashierHCRVoucherData", gModuleName)
         End Try
     End Function
 

@@ -58,7 +58,7 @@ Partial Public Class bCashierTransactions
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "DenominationReverse", gModuleName)
+            Throw LANVOVEXError(ex, "DenominationReverse", gModuleName)
         Finally
             mCashier = Nothing
         End Try
@@ -77,7 +77,7 @@ Partial Public Class bCashierTransactions
                 TellerToTellerAckReq = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "TellerToTellerAckReq", gModuleName)
+            Throw LANVOVEXError(ex, "TellerToTellerAckReq", gModuleName)
         Finally
             mdBankParameters = Nothing
         End Try

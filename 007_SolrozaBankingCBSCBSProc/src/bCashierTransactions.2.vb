@@ -87,7 +87,7 @@ Partial Public Class bCashierTransactions
         Catch ex As Exception
             ' The error is rethrown with the method and module name attached, and the original
             ' exception is passed in.
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -158,7 +158,7 @@ Partial Public Class bCashierTransactions
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 

@@ -6,7 +6,7 @@ Partial Public Class bCashierTransactions
 #Region "Private Methods"
 	''' <summary>
 	''' Posts the daily-ledger side of a cashier entry according to OptionId and updates the cashier
-	''' row. It returns blnDone, and any exception is rethrown through VSTLError.
+	''' row. It returns blnDone, and any exception is rethrown through LANVOVEXError.
 	''' </summary>
 	Private Function UpdateDailyTransactions(ByVal UpdateMode As DataUpdateEnum, Optional ByVal pIsWithToken As Boolean = False, Optional ByVal pScrollid As Integer = 0) As Boolean
 		' blnDone starts True, so an OptionId with no matching case, or a case that posts nothing,
@@ -1005,7 +1005,7 @@ Partial Public Class bCashierTransactions
             Return blnDone
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateDailyTransactions", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateDailyTransactions", gModuleName)
         Finally
             ' Data objects are released whether the method returns normally or throws.
             objDTrns = Nothing

@@ -92,7 +92,7 @@ Partial Public Class bCashierTransactions
             IsValidAcForMultiDep = bResult
             Exit Function
         Catch Ex As Exception
-            Throw VSTLError(Ex, ThisProcedure, gModuleName)
+            Throw LANVOVEXError(Ex, ThisProcedure, gModuleName)
         Finally
             LAccounts = Nothing
         End Try
@@ -110,7 +110,7 @@ Partial Public Class bCashierTransactions
             IsTrnExistsInCashierNo = dCashierTrn.IsTrnExistsInCashierNo(iBranchId, iCashierNo)
             Exit Function
         Catch Ex As Exception
-            Throw VSTLError(Ex, "IsTrnExistsInCashierNo", gModuleName)
+            Throw LANVOVEXError(Ex, "IsTrnExistsInCashierNo", gModuleName)
         Finally
             dCashierTrn = Nothing
         End Try
@@ -142,7 +142,7 @@ Partial Public Class bCashierTransactions
             End If
             IsValidChequeDate = bResult
         Catch Ex As Exception
-            Throw VSTLError(Ex, ThisProcedure, gModuleName)
+            Throw LANVOVEXError(Ex, ThisProcedure, gModuleName)
         End Try
 
     End Function
@@ -212,7 +212,7 @@ Partial Public Class bCashierTransactions
             Exit Function
 
         Catch Ex As Exception
-            Throw VSTLError(Ex, ThisProcedure, gModuleName)
+            Throw LANVOVEXError(Ex, ThisProcedure, gModuleName)
         Finally
             ' MyChequeBook is only created when the cheque number is non-zero, so it is
             ' checked before being cleared.
@@ -259,7 +259,7 @@ Partial Public Class bCashierTransactions
                 .InsertUpdateRecord(DataUpdateEnum.NewRecord)
             End With
         Catch Ex As Exception
-            Throw VSTLError(Ex, ThisProcedure, gModuleName)
+            Throw LANVOVEXError(Ex, ThisProcedure, gModuleName)
         Finally
             ' Dispose runs even when the insert throws, and it is skipped if construction
             ' failed.

@@ -11,7 +11,7 @@ Partial Public Class bCashierTransactions
     ''' <summary>
     ''' Rejects one cashier transaction. It returns True when the reject completes or the record
     ''' already has Status 9, and False when a check or a required step fails, with the reason left
-    ''' in ErrorStr. Any exception is rethrown through VSTLError.
+    ''' in ErrorStr. Any exception is rethrown through LANVOVEXError.
     ''' </summary>
     Public Function Reject(ByVal iBranchId As Integer, ByVal vTrnDate As Object, ByVal lngDlyAuto As Integer, ByVal lngCashierAuto As Integer, ByVal iSpr As Integer, ByVal iAuthoNode As Short) As Boolean
         Dim dtTrnWithLevel As DataTable
@@ -449,7 +449,7 @@ RejectAlreadyDone:
 RejectOver:
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Reject", gModuleName)
+            Throw LANVOVEXError(ex, "Reject", gModuleName)
 
         Finally
             ' These references are released on every exit, including when an exception is

@@ -126,7 +126,7 @@ Partial Public Class bCashierTransactions
             Next
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidForRejection", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidForRejection", gModuleName)
         End Try
     End Function
 
@@ -139,7 +139,7 @@ Partial Public Class bCashierTransactions
             Dim objGovtDetails As bTrnGovernment
             objDailyTrn = MyDailyTrn
             ' A missing details object makes the property reads below throw, and that exception is
-            ' rethrown through VSTLError.
+            ' rethrown through LANVOVEXError.
             objGovtDetails = objDailyTrn.GovtDetailsObj
             ' Every check runs, so the caller gets all missing government details at once.
             ' Messages are appended to any text already in ErrorStr, which this method does not
@@ -169,13 +169,13 @@ Partial Public Class bCashierTransactions
             objGovtDetails = Nothing
             objDailyTrn = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidForGovt", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidForGovt", gModuleName)
         End Try
     End Function
 
     ''' <summary>
     ''' Returns the result of bTokenMaster.ReleaseToken, and any exception is rethrown through
-    ''' VSTLError.
+    ''' LANVOVEXError.
     ''' </summary>
     Private Function ReleaseToken(ByVal iBranchId As Integer, ByVal sTokenId As String) As Boolean
         Dim objTokenMaster As bTokenMaster
@@ -183,7 +183,7 @@ Partial Public Class bCashierTransactions
             objTokenMaster = New bTokenMaster
             Return objTokenMaster.ReleaseToken(iBranchId, sTokenId)
         Catch ex As Exception
-            Throw VSTLError(ex, "ReleaseToken", gModuleName)
+            Throw LANVOVEXError(ex, "ReleaseToken", gModuleName)
         Finally
             objTokenMaster = Nothing
         End Try
@@ -196,7 +196,7 @@ Partial Public Class bCashierTransactions
 
             Return objData.GetCashierTypeByCashierNo(iBranchId, lgCashierNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCashierType", gModuleName)
+            Throw LANVOVEXError(ex, "GetCashierType", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -214,7 +214,7 @@ Partial Public Class bCashierTransactions
             GetListForDeletion = dtblDelTrns
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForDeletion", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForDeletion", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -224,7 +224,7 @@ Partial Public Class bCashierTransactions
         Try
             Return Me.gAccountName(dblAcNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcName", gModuleName)
+            Throw LANVOVEXError(ex, "GetAcName", gModuleName)
         End Try
     End Function
 
@@ -244,7 +244,7 @@ Partial Public Class bCashierTransactions
                 If Not IsNothing(SerialNumber) Then
                     ' Serial stays 0 when no serial is passed, and Val turns non-numeric text into
                     ' 0. CShort throws for values beyond the Short range, and that exception is
-                    ' rethrown through VSTLError.
+                    ' rethrown through LANVOVEXError.
                     Serial = CShort(Val(SerialNumber))
                 End If
                 ' When the account record cannot be loaded the method fails with Msg0171 before
@@ -476,7 +476,7 @@ Partial Public Class bCashierTransactions
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidAccount", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidAccount", gModuleName)
         Finally
             objAccount = Nothing
         End Try

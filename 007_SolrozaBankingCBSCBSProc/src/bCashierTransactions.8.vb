@@ -70,7 +70,7 @@ Partial Public Class bCashierTransactions
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillDenominationValues", gModuleName)
+            Throw LANVOVEXError(ex, "FillDenominationValues", gModuleName)
         End Try
     End Sub
 
@@ -119,7 +119,7 @@ Partial Public Class bCashierTransactions
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidTeller", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidTeller", gModuleName)
         End Try
     End Function
 
@@ -150,7 +150,7 @@ Partial Public Class bCashierTransactions
                 End Select
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "SetTrnSubOption", gModuleName)
+            Throw LANVOVEXError(ex, "SetTrnSubOption", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -187,7 +187,7 @@ Partial Public Class bCashierTransactions
             End If
             GetListToAuthoriseDivertedTrn = rsTemp
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToAuthoriseDivertedTrn", gModuleName)
+            Throw LANVOVEXError(ex, "GetListToAuthoriseDivertedTrn", gModuleName)
         Finally
             objDCashier = Nothing
         End Try
@@ -200,7 +200,7 @@ Partial Public Class bCashierTransactions
             objUsers = New bUsers()
             blnResult = objUsers.CheckLevels(retOprLvl, retSprLvl, pOperator, "", pSprId, "")
         Catch ex As Exception
-            Throw VSTLError(ex, "FetchLevels", gModuleName)
+            Throw LANVOVEXError(ex, "FetchLevels", gModuleName)
         Finally
             objUsers = Nothing
         End Try
@@ -211,7 +211,7 @@ Partial Public Class bCashierTransactions
             objDCashier = New dCashierTransactions
             GetListForOnlyDenominationEntry = objDCashier.GetListForOnlyDenominationEntry(pBranchId)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForOnlyDenominationEntry", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForOnlyDenominationEntry", gModuleName)
         Finally
             objDCashier = Nothing
         End Try
@@ -240,7 +240,7 @@ Partial Public Class bCashierTransactions
                 SendToBulletinBoard = .InsertUpdateRecord(DataUpdateEnum.chInsert)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "SendToBulletinBoard", gModuleName)
+            Throw LANVOVEXError(ex, "SendToBulletinBoard", gModuleName)
         Finally
             objBulletin = Nothing
         End Try
@@ -328,7 +328,7 @@ Partial Public Class bCashierTransactions
                 End With
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkAsRecdByCashier", gModuleName)
+            Throw LANVOVEXError(ex, "MarkAsRecdByCashier", gModuleName)
         End Try
     End Function
     Public Function GetListToMarkAsRecdByCashier(ByVal pTerminalNo As Integer, ByVal pBranchId As Integer) As DataTable
@@ -337,7 +337,7 @@ Partial Public Class bCashierTransactions
             objDCashier = New dCashierTransactions
             GetListToMarkAsRecdByCashier = objDCashier.GetListToMarkAsRecdByCashier(pTerminalNo, pBranchId)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToMarkAsRecdByCashier", gModuleName)
+            Throw LANVOVEXError(ex, "GetListToMarkAsRecdByCashier", gModuleName)
         Finally
             objDCashier = Nothing
         End Try
@@ -367,7 +367,7 @@ Partial Public Class bCashierTransactions
 
             Return pReturnValue
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidForFundsTrf", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidForFundsTrf", gModuleName)
         Finally
             objBranch = Nothing
         End Try
@@ -406,7 +406,7 @@ Partial Public Class bCashierTransactions
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTellerGLAcno", gModuleName)
+            Throw LANVOVEXError(ex, "GetTellerGLAcno", gModuleName)
         Finally
             objBankPara = Nothing
             objCashierAccounts = Nothing
@@ -490,7 +490,7 @@ Partial Public Class bCashierTransactions
                 .CurrencyCode = ""
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "InitCashierObj", gModuleName)
+            Throw LANVOVEXError(ex, "InitCashierObj", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -510,7 +510,7 @@ Partial Public Class bCashierTransactions
             objCurrency = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNOSTROGLAcno", gModuleName)
+            Throw LANVOVEXError(ex, "GetNOSTROGLAcno", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -526,7 +526,7 @@ Partial Public Class bCashierTransactions
             objCurrency = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAuctionGLAcno", gModuleName)
+            Throw LANVOVEXError(ex, "GetAuctionGLAcno", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -542,7 +542,7 @@ Partial Public Class bCashierTransactions
             objCurrency = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCommissionPLAcno", gModuleName)
+            Throw LANVOVEXError(ex, "GetCommissionPLAcno", gModuleName)
         End Try
     End Function
 End Class

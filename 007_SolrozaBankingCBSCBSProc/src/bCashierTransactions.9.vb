@@ -168,7 +168,7 @@ Partial Public Class bCashierTransactions
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "IsValidCashInTransitTrans", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidCashInTransitTrans", gModuleName)
         End Try
     End Function
 
@@ -192,7 +192,7 @@ Partial Public Class bCashierTransactions
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsCashInTransAcInCredit", gModuleName)
+            Throw LANVOVEXError(ex, "IsCashInTransAcInCredit", gModuleName)
         End Try
     End Function
 
@@ -314,7 +314,7 @@ Partial Public Class bCashierTransactions
             objCashier = Nothing
             Return IsValid
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -346,7 +346,7 @@ Partial Public Class bCashierTransactions
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteCashierTrn", gModuleName)
+            Throw LANVOVEXError(ex, "DeleteCashierTrn", gModuleName)
         Finally
             ' Finally also runs on the Exit Function path.
             objCashierTran = Nothing

@@ -50,7 +50,7 @@ Public Class bCellProviderMaster
 			
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "FillProperties", gModuleName)
+			Throw LANVOVEXError(ex, "FillProperties", gModuleName)
 		End Try
 	End Sub
 	
@@ -69,7 +69,7 @@ Public Class bCellProviderMaster
 			
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "FillRs", gModuleName)
+			Throw LANVOVEXError(ex, "FillRs", gModuleName)
 		End Try
     End Sub
 	
@@ -93,7 +93,7 @@ Public Class bCellProviderMaster
 			
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetRecord", gModuleName)
+			Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             mObj = Nothing
         End Try
@@ -139,7 +139,7 @@ Public Class bCellProviderMaster
 		    Exit Function
 		
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             mObj = Nothing
         End Try
@@ -175,7 +175,7 @@ Public Class bCellProviderMaster
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
     End Sub
 	
@@ -193,7 +193,7 @@ Public Class bCellProviderMaster
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             mObj = Nothing
         End Try
@@ -208,7 +208,7 @@ Public Class bCellProviderMaster
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextCode", gModuleName)
+            Throw LANVOVEXError(ex, "GetNextCode", gModuleName)
         Finally
             mObj = Nothing
         End Try

@@ -5,7 +5,7 @@ Imports Solroza.Banking.CBS.CBSData
 Imports System.Web
 
 Partial Public Class bChangeHistory
-    Inherits CBSProc.BusinessCommon
+    Inherits Solroza.Banking.CBS.CBSProc.BusinessCommon
     Implements IDisposable
     ''' <summary>
     ''' Holds the last record loaded by GetRecord or built by InsertUpdateRecord. FillProperties and
@@ -287,7 +287,7 @@ Partial Public Class bChangeHistory
                 AuthoDate = IIf(IsDBNull(.Rows(0).Item("AuthoDate")), DBNull.Value, .Rows(0).Item("AuthoDate"))
             End With
         Catch excp As Exception
-            Throw VSTLError(excp, "FillProperties", gModuleName)
+            Throw LANVOVEXError(excp, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -325,7 +325,7 @@ Partial Public Class bChangeHistory
                 dr.Item("AuthoDate") = IIf(IsDateNull(AuthoDate), DBNull.Value, AuthoDate)
             End With
         Catch excp As Exception
-            Throw VSTLError(excp, "FillRs", gModuleName)
+            Throw LANVOVEXError(excp, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -345,7 +345,7 @@ Partial Public Class bChangeHistory
 
             Catch excp As Exception
 
-                Throw VSTLError(excp, "GetRecord", gModuleName)
+                Throw LANVOVEXError(excp, "GetRecord", gModuleName)
             End Try
         End Using
     End Function
@@ -384,7 +384,7 @@ Partial Public Class bChangeHistory
                 ' a working data layer.
                 ex.Data.Add("ChgHistTable", CInt(TableCode) & " " & dObj.GetTableName(TableCode))
                 ex.Data.Add("ChgHistField", FieldCode)
-                Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+                Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
             End Try
         End Using
     End Function
@@ -436,7 +436,7 @@ Partial Public Class bChangeHistory
             mvarAuthorised = 0
 
         Catch excp As Exception
-            Throw VSTLError(excp, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(excp, "RecordChanges", gModuleName)
         Finally
             robj = Nothing
         End Try
@@ -551,7 +551,7 @@ Partial Public Class bChangeHistory
             ' can be traced to the column being audited.
             excp.Data.Add("ChgHistTable", pTableName)
             excp.Data.Add("ChgHistField", pFieldName)
-            Throw VSTLError(excp, "AddChanges", gModuleName)
+            Throw LANVOVEXError(excp, "AddChanges", gModuleName)
         End Try
     End Function
 
@@ -560,7 +560,7 @@ Partial Public Class bChangeHistory
             Dim robj As New dChangeHistory
             GetTableCode = robj.GetTableCode(pTableName)
         Catch excp As Exception
-            Throw VSTLError(excp, "GetTableCode", gModuleName)
+            Throw LANVOVEXError(excp, "GetTableCode", gModuleName)
         End Try
     End Function
 
@@ -569,7 +569,7 @@ Partial Public Class bChangeHistory
             Dim robj As New dChangeHistory
             GetFieldCode = robj.GetFieldCode(pTableName, pFieldName)
         Catch excp As Exception
-            Throw VSTLError(excp, "GetFieldCode", gModuleName)
+            Throw LANVOVEXError(excp, "GetFieldCode", gModuleName)
         End Try
     End Function
 
@@ -587,7 +587,7 @@ Partial Public Class bChangeHistory
             Dim dic As New dChangeHistory
             Return dic.fSetInsDates(pAcNo, pBranchCode, pStartDt, pEndDt, pLimitNo, pForEffOrRenDate)
         Catch excp As Exception
-            Throw VSTLError(excp, "sSetInsDates", gModuleName)
+            Throw LANVOVEXError(excp, "sSetInsDates", gModuleName)
         End Try
     End Function
 
@@ -601,7 +601,7 @@ Partial Public Class bChangeHistory
             Dim dic As New dChangeHistory
             Return dic.fSetDocDates(pAcNo, pBranchCode, pStartDt, pEndDt, pLimitNo, pForEffOrRenDate)
         Catch excp As Exception
-            Throw VSTLError(excp, "fSetDocDates", gModuleName)
+            Throw LANVOVEXError(excp, "fSetDocDates", gModuleName)
         End Try
     End Function
 
@@ -615,7 +615,7 @@ Partial Public Class bChangeHistory
             Dim dic As New dChangeHistory
             Return dic.fSetStockDates(pAcNo, pBranchCode, pStartDt, pEndDt, pLimitNo, pForEffOrRenDate)
         Catch excp As Exception
-            Throw VSTLError(excp, "fSetStockDates", gModuleName)
+            Throw LANVOVEXError(excp, "fSetStockDates", gModuleName)
         End Try
     End Function
 
@@ -629,7 +629,7 @@ Partial Public Class bChangeHistory
             Dim dic As New dChangeHistory
             Return dic.fSetReveiwDates(pAcNo, pBranchCode, pStartDt, pEndDt, pLimitNo, pForEffOrRenDate)
         Catch excp As Exception
-            Throw VSTLError(excp, "fSetReveiwDates", gModuleName)
+            Throw LANVOVEXError(excp, "fSetReveiwDates", gModuleName)
         End Try
     End Function
 
@@ -645,7 +645,7 @@ Partial Public Class bChangeHistory
             Dim dic As New dChangeHistory
             Return dic.fSetIncrPLrRate(pAcNo, pBranchCode, pStartDt, pEndDt, pForEffOrRenDate)
         Catch excp As Exception
-            Throw VSTLError(excp, "fSetPLRRates", gModuleName)
+            Throw LANVOVEXError(excp, "fSetPLRRates", gModuleName)
         End Try
     End Function
 
@@ -658,7 +658,7 @@ Partial Public Class bChangeHistory
             Dim dic As New dChangeHistory
             Return dic.fSetDrawingPower(pAcNo, pBranchCode, pStartDt, pEndDt, pLimitNo)
         Catch excp As Exception
-            Throw VSTLError(excp, "fSetDrawingPower", gModuleName)
+            Throw LANVOVEXError(excp, "fSetDrawingPower", gModuleName)
         End Try
     End Function
 
@@ -671,7 +671,7 @@ Partial Public Class bChangeHistory
             Dim dic As New dChangeHistory
             Return dic.fSetLimitAmount(pAcNo, pBranchCode, pStartDt, pEndDt, pLimitNo)
         Catch excp As Exception
-            Throw VSTLError(excp, "fSetLimitAmount", gModuleName)
+            Throw LANVOVEXError(excp, "fSetLimitAmount", gModuleName)
         End Try
     End Function
 
@@ -688,7 +688,7 @@ Partial Public Class bChangeHistory
             Next
             Return dt
         Catch excp As Exception
-            Throw VSTLError(excp, "GetListForAccountCorrection", gModuleName)
+            Throw LANVOVEXError(excp, "GetListForAccountCorrection", gModuleName)
         End Try
     End Function
 
@@ -739,7 +739,7 @@ Partial Public Class bChangeHistory
                 GetProcessName = "Ag. Clearing Interest"
             End If
         Catch excp As Exception
-            Throw VSTLError(excp, "GetProcessName", gModuleName)
+            Throw LANVOVEXError(excp, "GetProcessName", gModuleName)
         End Try
     End Function
 
@@ -751,7 +751,7 @@ Partial Public Class bChangeHistory
         Try
             Return dObj.MarkCorrectedAccount(iBranchCode, dblAcNo, sprUserID, lgBatchId)
         Catch excp As Exception
-            Throw VSTLError(excp, "MarkCorrectedAccount", gModuleName)
+            Throw LANVOVEXError(excp, "MarkCorrectedAccount", gModuleName)
         End Try
     End Function
 
@@ -796,7 +796,7 @@ Partial Public Class bChangeHistory
             End If
             Return dt
         Catch excp As Exception
-            Throw VSTLError(excp, "GetListByBatchId", gModuleName)
+            Throw LANVOVEXError(excp, "GetListByBatchId", gModuleName)
         End Try
     End Function
 
@@ -843,7 +843,7 @@ Partial Public Class bChangeHistory
 
             Return dt
         Catch excp As Exception
-            Throw VSTLError(excp, "GetCorrectedListByTableCode", gModuleName)
+            Throw LANVOVEXError(excp, "GetCorrectedListByTableCode", gModuleName)
         End Try
     End Function
 
@@ -864,7 +864,7 @@ Partial Public Class bChangeHistory
             Next
             Return dt
         Catch excp As Exception
-            Throw VSTLError(excp, "GetListForCustomerCorrection", gModuleName)
+            Throw LANVOVEXError(excp, "GetListForCustomerCorrection", gModuleName)
         End Try
     End Function
 
@@ -873,7 +873,7 @@ Partial Public Class bChangeHistory
             Dim dObj As New dChangeHistory
             Return dObj.GetListForLimitCorrection(pBranchId, pAcNo, pLimitNo)
         Catch excp As Exception
-            Throw VSTLError(excp, "GetListForLimitCorrection", gModuleName)
+            Throw LANVOVEXError(excp, "GetListForLimitCorrection", gModuleName)
         End Try
     End Function
 
@@ -882,7 +882,7 @@ Partial Public Class bChangeHistory
             Dim dObj As New dChangeHistory
             Return dObj.GetListForDailyDepAgentCorr(pBranchId, pAgentCode)
         Catch excp As Exception
-            Throw VSTLError(excp, "GetListForDailyDepAgentCorr", gModuleName)
+            Throw LANVOVEXError(excp, "GetListForDailyDepAgentCorr", gModuleName)
         End Try
     End Function
 
@@ -891,7 +891,7 @@ Partial Public Class bChangeHistory
             Dim dObj As New dChangeHistory
             Return dObj.GetListForGuaranteeCorr(9999, pGuaranteeType)
         Catch excp As Exception
-            Throw VSTLError(excp, "GetListForGuaranteeCorr", gModuleName)
+            Throw LANVOVEXError(excp, "GetListForGuaranteeCorr", gModuleName)
         End Try
     End Function
 
@@ -912,7 +912,7 @@ Partial Public Class bChangeHistory
             Dim dObj As New dChangeHistory
             Return dObj.GetRecordsForTables(ListOfBranches, ListOfTables, Startdate, EndDate, mShowSecondDate, pFAcno, ptAcno, menuRights, mForCustCorr, Fromuser, touser, Fusernm, Tousernm)
         Catch excp As Exception
-            Throw VSTLError(excp, "GetRecordsForTables", gModuleName)
+            Throw LANVOVEXError(excp, "GetRecordsForTables", gModuleName)
         End Try
     End Function
 
@@ -921,7 +921,7 @@ Partial Public Class bChangeHistory
             Dim dObj As New dChangeHistory
             Return dObj.GetListForUserCorrection(intUserCode, lngBranchcode)
         Catch excp As Exception
-            Throw VSTLError(excp, "GetListForUserCorr", gModuleName)
+            Throw LANVOVEXError(excp, "GetListForUserCorr", gModuleName)
         End Try
     End Function
 
@@ -930,7 +930,7 @@ Partial Public Class bChangeHistory
             Dim dObj As New dChangeHistory
             Return dObj.GetListForGuaranteeIssueCorrection(pBranchId, pAcNo, pGuaranteeNo)
         Catch excp As Exception
-            Throw VSTLError(excp, "GetListForGuaranteeIssueCorrection", gModuleName)
+            Throw LANVOVEXError(excp, "GetListForGuaranteeIssueCorrection", gModuleName)
         End Try
     End Function
 
@@ -939,7 +939,7 @@ Partial Public Class bChangeHistory
             Dim dObj As New dChangeHistory
             Return dObj.GetListForLockerMstCorrection(pBranchId, pLockerType, pLockerNo)
         Catch excp As Exception
-            Throw VSTLError(excp, "GetListForLockerMstCorrection", gModuleName)
+            Throw LANVOVEXError(excp, "GetListForLockerMstCorrection", gModuleName)
         End Try
     End Function
 
@@ -955,7 +955,7 @@ Partial Public Class bChangeHistory
             Dim dObj As New dChangeHistory
             Return dObj.GetChangeHistory(pBranchId, pTableCode, pFromAcno, pToAcno, pFromDate, pToDate, pOrder, mCode)
         Catch excp As Exception
-            Throw VSTLError(excp, "GetChangeHistory", gModuleName)
+            Throw LANVOVEXError(excp, "GetChangeHistory", gModuleName)
         End Try
     End Function
 
@@ -964,7 +964,7 @@ Partial Public Class bChangeHistory
             Dim dObj As New dChangeHistory
             Return dObj.GetChangeHistorytableList()
         Catch excp As Exception
-            Throw VSTLError(excp, "GetChangeHistorytableList", gModuleName)
+            Throw LANVOVEXError(excp, "GetChangeHistorytableList", gModuleName)
         End Try
     End Function
 
@@ -978,7 +978,7 @@ Partial Public Class bChangeHistory
                 Return dObj.GetChangeHistorytableListConditionWise()
             End If
         Catch excp As Exception
-            Throw VSTLError(excp, "GetChangeHistorytableList", gModuleName)
+            Throw LANVOVEXError(excp, "GetChangeHistorytableList", gModuleName)
         End Try
     End Function
 
@@ -993,7 +993,7 @@ Partial Public Class bChangeHistory
             Next
             Return dt
         Catch excp As Exception
-            Throw VSTLError(excp, "GetListForCustomerPISCurrection", gModuleName)
+            Throw LANVOVEXError(excp, "GetListForCustomerPISCurrection", gModuleName)
         End Try
     End Function
 
@@ -1008,7 +1008,7 @@ Partial Public Class bChangeHistory
             Next
             Return dt
         Catch excp As Exception
-            Throw VSTLError(excp, "GetListForTerminalCorrection", gModuleName)
+            Throw LANVOVEXError(excp, "GetListForTerminalCorrection", gModuleName)
         End Try
     End Function
 
@@ -1047,7 +1047,7 @@ Partial Public Class bChangeHistory
                 End If
             End If
         Catch excp As Exception
-            Throw VSTLError(excp, "GetListForNewRecordByCode", gModuleName)
+            Throw LANVOVEXError(excp, "GetListForNewRecordByCode", gModuleName)
         End Try
     End Function
 
@@ -1056,7 +1056,7 @@ Partial Public Class bChangeHistory
             Dim dObj As New dChangeHistory
             Return dObj.GetListForPensionAcCorrection(PPONo)
         Catch excp As Exception
-            Throw VSTLError(excp, "GetListForPensionAcCorrection", gModuleName)
+            Throw LANVOVEXError(excp, "GetListForPensionAcCorrection", gModuleName)
         End Try
     End Function
 
@@ -1065,7 +1065,7 @@ Partial Public Class bChangeHistory
             Dim dObj As New dChangeHistory
             Return dObj.GetListForDPClientMasterCorrection(pAutoNo)
         Catch excp As Exception
-            Throw VSTLError(excp, "GetListForDPClientMasterCorrection", gModuleName)
+            Throw LANVOVEXError(excp, "GetListForDPClientMasterCorrection", gModuleName)
         End Try
     End Function
 

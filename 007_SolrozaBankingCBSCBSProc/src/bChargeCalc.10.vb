@@ -287,7 +287,7 @@ Partial Public Class bChargeCalc
             Call mObjDCharge.InsertUpdateRecord(rsPendingChg)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ApplyCharge", gModuleName)
+            Throw LANVOVEXError(ex, "ApplyCharge", gModuleName)
         Finally
             mObjDTrans = Nothing
             mObjDCharge = Nothing
@@ -423,7 +423,7 @@ Partial Public Class bChargeCalc
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "sSaveDailyTrn", gModuleName)
+            Throw LANVOVEXError(ex, "sSaveDailyTrn", gModuleName)
         End Try
     End Function
 
@@ -463,7 +463,7 @@ Partial Public Class bChargeCalc
             ' The saved table is also returned to the caller.
             TrsfToChgPaidDetails = mrsChgs
         Catch ex As Exception
-            Throw VSTLError(ex, "TrsfToChgPaidDetails", gModuleName)
+            Throw LANVOVEXError(ex, "TrsfToChgPaidDetails", gModuleName)
         End Try
     End Function
 End Class

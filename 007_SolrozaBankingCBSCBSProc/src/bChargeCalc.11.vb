@@ -79,7 +79,7 @@ Partial Public Class bChargeCalc
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         End Try
     End Function
 
@@ -93,7 +93,7 @@ Partial Public Class bChargeCalc
             lData = New dChargeCalc
             GetListForChgPaidDtls = lData.fGetListForChgPaidDtls(pStartDate, pEndDate, pStartBrCode, pEndBrCode, pStartAcNo, pEndAcNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForChgPaidDtls", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForChgPaidDtls", gModuleName)
         Finally
             lData = Nothing
         End Try
@@ -316,7 +316,7 @@ Partial Public Class bChargeCalc
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFunctionType", gModuleName)
+            Throw LANVOVEXError(ex, "GetFunctionType", gModuleName)
         Finally
             lAcMaster = Nothing
             lCharges = Nothing
@@ -467,7 +467,7 @@ Partial Public Class bChargeCalc
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFunTypeForGivenPatnSubPat", gModuleName)
+            Throw LANVOVEXError(ex, "GetFunTypeForGivenPatnSubPat", gModuleName)
         Finally
             lAcMaster = Nothing
             lCharges = Nothing

@@ -210,7 +210,7 @@ ExitRun:
                 StopCharges = ldblChgAmt * pSlabValue
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRunTimeChgForPatternSubPattern", gModuleName)
+            Throw LANVOVEXError(ex, "GetRunTimeChgForPatternSubPattern", gModuleName)
         Finally
             objChargeCalc = Nothing
             ldstGetPatSubPatTypeRule = Nothing
@@ -349,7 +349,7 @@ ExitRun:
                 pOutServiceTax = GetServiceTaxApplicable(pChargeNo, pPLAcno, lPatternNo, lSubPattern, pTrnDate, TrnChgForFlat, 0, pOutServiceTaxInfo, pOutServiceTaxVouchInfo, False, 0, 0)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "TrnChgForFlat", gModuleName)
+            Throw LANVOVEXError(ex, "TrnChgForFlat", gModuleName)
         End Try
     End Function
 

@@ -155,9 +155,9 @@ Partial Public Class bChargeCalc
                 Return Math.Round(lTranchgs, 2)
             End If
         Catch ex As Exception
-            ' Every failure, including a bad date in pTrnDate, leaves through VSTLError and does
+            ' Every failure, including a bad date in pTrnDate, leaves through LANVOVEXError and does
             ' not raise ErrorProcess.
-            Throw VSTLError(ex, "TrnChgForAmtnBT", gModuleName)
+            Throw LANVOVEXError(ex, "TrnChgForAmtnBT", gModuleName)
         End Try
 
     End Function

@@ -171,9 +171,9 @@ Partial Public Class bChargeCalc
                 TrnChgForAmtTypeOnly = Math.Round(lFinalCharge, 2)
             End If
         Catch ex As Exception
-            ' Any failure is rethrown as the result of VSTLError, tagged with this method and
+            ' Any failure is rethrown as the result of LANVOVEXError, tagged with this method and
             ' module name, so the caller never gets a partial charge.
-            Throw VSTLError(ex, "TrnChgForAmtTypeOnly", gModuleName)
+            Throw LANVOVEXError(ex, "TrnChgForAmtTypeOnly", gModuleName)
         Finally
             lobjChargeCalc = Nothing
             lobjCharge = Nothing

@@ -67,7 +67,7 @@ Partial Public Class bChargeCalc
                 pPLAcno = dtChg.Rows(0)("PLAcNo")
                 dtSlabs = obj.GetPatSubPatSlabs(vPatternNo, pSubPatNo)
                 ' Only the first type-rule row is read, so ApplyAmtType and BaseType must be
-                ' non-null there or CShort throws and the error is wrapped by VSTLError.
+                ' non-null there or CShort throws and the error is wrapped by LANVOVEXError.
                 dtTypeRule = obj.GetPatSubPatTypeRule(vPatternNo, sSubPatNo, vCalcBasis, vRate, vRuleVal1, vRuleVal2)
                 vApplyAmtType = CShort(dtTypeRule.Rows(0)("ApplyAmtType"))
                 vBaseType = CShort(dtTypeRule.Rows(0)("BaseType"))
@@ -154,7 +154,7 @@ Partial Public Class bChargeCalc
                 TrnChgForBaseTypeOnly = Math.Round(vCharges, 2)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "TrnChgForBaseTypeOnly", gModuleName)
+            Throw LANVOVEXError(ex, "TrnChgForBaseTypeOnly", gModuleName)
         Finally
             obj = Nothing
             rsChgMaster = Nothing
@@ -166,7 +166,7 @@ Partial Public Class bChargeCalc
             ' The output table must exist before any method adds rows to rsFinalOutPut.
             sCreateFinalRs()
         Catch ex As Exception
-            Throw VSTLError(ex, "New", gModuleName)
+            Throw LANVOVEXError(ex, "New", gModuleName)
         End Try
     End Sub
 
@@ -185,7 +185,7 @@ Partial Public Class bChargeCalc
 
 
             ' lngBrGrade stays "" when the branch is not found, and CShort("") then throws.
-            ' That reaches the caller as a VSTLError.
+            ' That reaches the caller as a LANVOVEXError.
             If rsBranchMaster.GetRecord(pBranchCode) = True Then lngBrGrade = rsBranchMaster.BranchGrade
 
             If rs.GetRecord(CShort(lngBrGrade), pAcType, pChargeNo) = True Then
@@ -206,7 +206,7 @@ Partial Public Class bChargeCalc
             End If
             UpdateChgPaidDates = True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateChgPaidDates", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateChgPaidDates", gModuleName)
         Finally
             obj = Nothing
             rs = Nothing
@@ -269,7 +269,7 @@ Partial Public Class bChargeCalc
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PrintList", gModuleName)
+            Throw LANVOVEXError(ex, "PrintList", gModuleName)
         End Try
     End Function
     Dim mCol1 As Integer() = New Integer(9) {}
@@ -291,7 +291,7 @@ Partial Public Class bChargeCalc
             RaiseEvent PrintNewChgType(pChargeDesc)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PrintAcTypeTitle", gModuleName)
+            Throw LANVOVEXError(ex, "PrintAcTypeTitle", gModuleName)
         End Try
 
     End Function
@@ -331,7 +331,7 @@ Partial Public Class bChargeCalc
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "AddRecToPendingCharges", gModuleName)
+            Throw LANVOVEXError(ex, "AddRecToPendingCharges", gModuleName)
         End Try
     End Function
     Public Function GetBaseTypeForPatSubPat(ByVal pPatternNo As String, _
@@ -346,7 +346,7 @@ Partial Public Class bChargeCalc
             ApplyAmtType = pBaseType
             Return pBaseType
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBaseTypeForPatSubPat", gModuleName)
+            Throw LANVOVEXError(ex, "GetBaseTypeForPatSubPat", gModuleName)
         Finally
             objSubPat = Nothing
         End Try
@@ -383,7 +383,7 @@ Partial Public Class bChargeCalc
                 FindMinBalCharges = mvarChgForAcNo
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FindMinBalCharges", gModuleName)
+            Throw LANVOVEXError(ex, "FindMinBalCharges", gModuleName)
         End Try
     End Function
 End Class

@@ -47,7 +47,7 @@ Partial Public Class bChargeCalc
 			Return objChg.GetPlAcNoForChg(pChargeNo, lAcType, lBrGrade, lCurrency)
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetPlAcNoForChg", gModuleName)
+			Throw LANVOVEXError(ex, "GetPlAcNoForChg", gModuleName)
 		Finally
 			lBrMaster = Nothing
 			objChg = Nothing
@@ -132,7 +132,7 @@ Partial Public Class bChargeCalc
 			GetReverseCommOnDailyDeposit = lTotalCommAmt
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetReverseCommOnDailyDeposit", gModuleName)
+			Throw LANVOVEXError(ex, "GetReverseCommOnDailyDeposit", gModuleName)
 
 		Finally
 			objChg = Nothing
@@ -302,7 +302,7 @@ Partial Public Class bChargeCalc
 			GetRunTimeCommForDailyDep = RoundOff(lTotalCommAmt, 0.05D)
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetRunTimeCommForDailyDep", gModuleName)
+			Throw LANVOVEXError(ex, "GetRunTimeCommForDailyDep", gModuleName)
 
 		Finally
 			objChg = Nothing

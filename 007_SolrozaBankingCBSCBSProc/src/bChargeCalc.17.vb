@@ -238,7 +238,7 @@ Partial Public Class bChargeCalc
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetServiceTaxApplicable", gModuleName)
+            Throw LANVOVEXError(ex, "GetServiceTaxApplicable", gModuleName)
         Finally
             NewSTaxBreakUp = Replace(NewSTaxBreakUp, "¥", pInOutComm_Chg)
             pOutSTaxVoucherInfo = Replace(pOutSTaxVoucherInfo, "¥", pInOutComm_Chg)

@@ -211,7 +211,7 @@ Partial Public Class bChargeCalc
             End If
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetServiceTaxApplicableAUCB", gModuleName)
+            Throw LANVOVEXError(ex, "GetServiceTaxApplicableAUCB", gModuleName)
         Finally
             ' Finally runs on every exit, including exceptions, so the breakup and voucher info
             ' always carry the charge as it stands at that point.
@@ -296,7 +296,7 @@ Partial Public Class bChargeCalc
             Return Nothing
         Catch ex As Exception
 
-            Throw VSTLError(ex, "SplfCalculateChargesForPeriod", gModuleName)
+            Throw LANVOVEXError(ex, "SplfCalculateChargesForPeriod", gModuleName)
         Finally
             ' Only the ORACLE-type name is dropped here, and only the last name built in the loop.
             If lbChargeCalc.DBType = EnumClass.DataBaseTypeEnum.ORACLE Then

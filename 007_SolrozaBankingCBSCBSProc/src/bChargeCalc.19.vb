@@ -299,7 +299,7 @@ Partial Public Class bChargeCalc
             End With
             rsAcNoNav = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "CalculateChargesOnMinimumBalanceSPL", gModuleName)
+            Throw LANVOVEXError(ex, "CalculateChargesOnMinimumBalanceSPL", gModuleName)
         End Try
     End Sub
 
@@ -326,7 +326,7 @@ Partial Public Class bChargeCalc
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAccountNumberFromACType", gModuleName)
+            Throw LANVOVEXError(ex, "GetAccountNumberFromACType", gModuleName)
         End Try
 
 
@@ -348,7 +348,7 @@ Partial Public Class bChargeCalc
             End If
             bAccountMaster = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAccountBalance", gModuleName)
+            Throw LANVOVEXError(ex, "GetAccountBalance", gModuleName)
         End Try
 
 
@@ -452,7 +452,7 @@ Partial Public Class bChargeCalc
                 End With
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "FChGForAverageBalance", gModuleName)
+            Throw LANVOVEXError(ex, "FChGForAverageBalance", gModuleName)
         End Try
     End Function
 #End Region

@@ -282,8 +282,8 @@ NextAcType:
 			' The return value is always Nothing. Results come back only through dtFinal.
 			fCalculateChargesForPeriod = Nothing
 		Catch ex As Exception
-			' Errors are rethrown through VSTLError tagged with this method and module name.
-			Throw VSTLError(ex, "fCalculateChargesForPeriod", gModuleName)
+			' Errors are rethrown through LANVOVEXError tagged with this method and module name.
+			Throw LANVOVEXError(ex, "fCalculateChargesForPeriod", gModuleName)
 		Finally
 			ChargeMstObj = Nothing
 			BrMstObj = Nothing

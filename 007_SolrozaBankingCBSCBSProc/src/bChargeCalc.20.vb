@@ -159,7 +159,7 @@ A:
                 StopCharges = roundChgAmount * pSlabValue
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetChgForPatSubPat_ValueFinder", gModuleName)
+            Throw LANVOVEXError(ex, "GetChgForPatSubPat_ValueFinder", gModuleName)
         Finally
             dchgcalc = Nothing
             rPatSubPat = Nothing
@@ -174,7 +174,7 @@ A:
             Exit Sub
 
         Catch ex As Exception
-            Throw VSTLError(ex, "AddToLog", gModuleName)
+            Throw LANVOVEXError(ex, "AddToLog", gModuleName)
         End Try
     End Sub
 
@@ -221,7 +221,7 @@ A:
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckFDBalanceForMinimumBalanceCharges", gModuleName)
+            Throw LANVOVEXError(ex, "CheckFDBalanceForMinimumBalanceCharges", gModuleName)
         End Try
 
     End Function
@@ -317,7 +317,7 @@ A:
             ' Pending records are written once, here, and only when no early exit happened.
             chgcalc.InsertUpdateRecord(rsPendingChg)
         Catch ex As Exception
-            Throw VSTLError(ex, "ApplyChargesForPartystatement", gModuleName)
+            Throw LANVOVEXError(ex, "ApplyChargesForPartystatement", gModuleName)
         Finally
             pendingcharges = Nothing
             chgcalc = Nothing
@@ -329,7 +329,7 @@ A:
             Dim chgcalc As New CBSData.dChargeCalc
             GetAgentWiseCollectionForPeriod = chgcalc.GetAgentWiseCollectionForPeriod(pAgent, pBranchCode, pfromDate, pToDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAgentWiseCollectionForPeriod", gModuleName)
+            Throw LANVOVEXError(ex, "GetAgentWiseCollectionForPeriod", gModuleName)
         Finally
         End Try
     End Function
@@ -339,7 +339,7 @@ A:
             Dim chgcalc As New CBSData.dChargeCalc
             GetBrokerageForPeriod = chgcalc.GetBrokerageForPeriod(pAgent, pBranchCode, pfromDate, pToDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBrokerageForPeriod", gModuleName)
+            Throw LANVOVEXError(ex, "GetBrokerageForPeriod", gModuleName)
         Finally
         End Try
     End Function
@@ -348,7 +348,7 @@ A:
             Dim chgcalc As New CBSData.dChargeCalc
             GetGovtBondDepositForPeriod = chgcalc.GetGovtBondDepositForPeriod(pBranchCode, pfromDate, pToDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetGovtBondDepositForPeriod", gModuleName)
+            Throw LANVOVEXError(ex, "GetGovtBondDepositForPeriod", gModuleName)
         Finally
         End Try
     End Function
@@ -399,7 +399,7 @@ A:
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "sChargesApplayAcWithZeroBal", gModuleName)
+            Throw LANVOVEXError(ex, "sChargesApplayAcWithZeroBal", gModuleName)
         End Try
     End Function
 
@@ -409,7 +409,7 @@ A:
             dChgCalc = New CBSData.dChargeCalc
             FindNoOfChequeDeposit = dChgCalc.FindNoOfChequeDeposit(pAcNo, pStDt, pEndDt)
         Catch ex As Exception
-            Throw VSTLError(ex, "FindNoOfChequeDeposit", gModuleName)
+            Throw LANVOVEXError(ex, "FindNoOfChequeDeposit", gModuleName)
         Finally
             dChgCalc = Nothing
         End Try

@@ -140,7 +140,7 @@ Partial Public Class bChargeCalc : Inherits BusinessCommon
             FChGForChequeDeposit = mCalcGName
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FChGForChequeDeposit", gModuleName)
+            Throw LANVOVEXError(ex, "FChGForChequeDeposit", gModuleName)
         End Try
     End Function
 
@@ -152,7 +152,7 @@ Partial Public Class bChargeCalc : Inherits BusinessCommon
             mBalance = mData.GetBalanceForCashDepForClgTrans(pAcno)
             Return mBalance
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBalanceForCashDepForClgTrans", gModuleName)
+            Throw LANVOVEXError(ex, "GetBalanceForCashDepForClgTrans", gModuleName)
         Finally
             mData = Nothing
         End Try
@@ -332,7 +332,7 @@ Partial Public Class bChargeCalc : Inherits BusinessCommon
 ' return value.
 CloseHandler:
         Catch ex As Exception
-            Throw VSTLError(ex, "GetServicetaxNew", gModuleName)
+            Throw LANVOVEXError(ex, "GetServicetaxNew", gModuleName)
         Finally
             'replacing old ¥ with revised service commission for Proper installment cumulative STAX creation
             pOutSTaxVoucherInfo = Replace(pOutSTaxVoucherInfo, "¥", pInOutComm_Chg)

@@ -212,7 +212,7 @@ MainSTaxonly:
 
 ExitProc:
         Catch ex As Exception
-            Throw VSTLError(ex, "GetServicetax", gModuleName)
+            Throw LANVOVEXError(ex, "GetServicetax", gModuleName)
         Finally
             ' This is set in Finally, so every exit through ExitProc returns the total built so
             ' far, or 0 if none.
@@ -231,7 +231,7 @@ ExitProc:
             FindTotalCashWithdrawals = objChgCalc.FindTotalCashWithdrawals(pAcNo, pStDt, pEndDt, mStrTmptable, mAllDebit)
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "FindTotalCashWithdrawals", gModuleName)
+            Throw LANVOVEXError(ex, "FindTotalCashWithdrawals", gModuleName)
         Finally
             objChgCalc = Nothing
         End Try
@@ -333,7 +333,7 @@ ExitProc:
 
             FChGForCashDepositForAmount = CDec(pCalcCharge)
         Catch ex As Exception
-            Throw VSTLError(ex, "FChGForCashDepositForAmount", gModuleName)
+            Throw LANVOVEXError(ex, "FChGForCashDepositForAmount", gModuleName)
         End Try
     End Function
 
@@ -431,7 +431,7 @@ ExitProc:
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ApplyChargesForCommitment", gModuleName)
+            Throw LANVOVEXError(ex, "ApplyChargesForCommitment", gModuleName)
         End Try
     End Function
 

@@ -132,7 +132,7 @@ Partial Public Class bChargeCalc
 NoRec:
         Catch ex As Exception
             ' Errors are logged and not rethrown, so callers see a result of 0.
-            VSTLError(ex, "GetTurnOverCharges", "frmTurnOvercharges")
+            LANVOVEXError(ex, "GetTurnOverCharges", "frmTurnOvercharges")
         Finally
         End Try
 
@@ -184,7 +184,7 @@ NoRec:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ApplyChargesForTurnover", gModuleName)
+            Throw LANVOVEXError(ex, "ApplyChargesForTurnover", gModuleName)
         End Try
 
     End Function
@@ -258,7 +258,7 @@ NoRec:
 ' An unknown account, or one with no pattern, returns 0. Errors are rethrown.
 NoRec:
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateCommitmentCharges", gModuleName)
+            Throw LANVOVEXError(ex, "GenerateCommitmentCharges", gModuleName)
         End Try
     End Function
 
@@ -291,7 +291,7 @@ NoRec:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fFindSlabOnAmt", gModuleName)
+            Throw LANVOVEXError(ex, "fFindSlabOnAmt", gModuleName)
         End Try
 
     End Function
@@ -383,7 +383,7 @@ NoRec:
             FChGForAmountBalance = IntChg
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "FChGForAverageBalance", gModuleName)
+            Throw LANVOVEXError(ex, "FChGForAverageBalance", gModuleName)
         End Try
     End Function
 End Class

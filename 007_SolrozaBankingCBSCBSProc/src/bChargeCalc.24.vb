@@ -91,7 +91,7 @@ Partial Public Class bChargeCalc : Inherits BusinessCommon
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FChGForInterBranchTrnChg", gModuleName)
+            Throw LANVOVEXError(ex, "FChGForInterBranchTrnChg", gModuleName)
         End Try
 
         Return mChg
@@ -229,7 +229,7 @@ Partial Public Class bChargeCalc : Inherits BusinessCommon
 
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "FChGForMthsBelowMinBalForSingleVch", gModuleName)
+            Throw LANVOVEXError(ex, "FChGForMthsBelowMinBalForSingleVch", gModuleName)
         End Try
         Return mTmpChg
     End Function

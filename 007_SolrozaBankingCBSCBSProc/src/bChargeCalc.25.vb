@@ -111,7 +111,7 @@ Partial Public Class bChargeCalc
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FChGForAllWithdrawEntry", gModuleName)
+            Throw LANVOVEXError(ex, "FChGForAllWithdrawEntry", gModuleName)
         End Try
 
         FChGForAllWithdrawEntry = ChargeAmt

@@ -390,7 +390,7 @@ Partial Public Class bChargeCalc
             End If
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidForChargesNew", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidForChargesNew", gModuleName)
         Finally
             ' Runs on every exit, early Returns included, so the account table is always cleared
             ' and disposed.
@@ -434,7 +434,7 @@ Partial Public Class bChargeCalc
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IBEntryAllowedForUser", gModuleName)
+            Throw LANVOVEXError(ex, "IBEntryAllowedForUser", gModuleName)
         Finally
             objPassingLevel = Nothing
         End Try
@@ -472,7 +472,7 @@ Partial Public Class bChargeCalc
             lBranchHoAccounts = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckInterBrAcExists", gModuleName)
+            Throw LANVOVEXError(ex, "CheckInterBrAcExists", gModuleName)
         End Try
 
     End Function
@@ -499,7 +499,7 @@ Partial Public Class bChargeCalc
 
             Return lAvgBal
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAvgBalanceARS", gModuleName)
+            Throw LANVOVEXError(ex, "GetAvgBalanceARS", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -518,7 +518,7 @@ Partial Public Class bChargeCalc
 
             Return lAvgBal
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAvgBalanceARS", gModuleName)
+            Throw LANVOVEXError(ex, "GetAvgBalanceARS", gModuleName)
         Finally
             objData = Nothing
         End Try

@@ -62,7 +62,7 @@ Partial Public Class bChargeCalc
             End If
             GetPortfolioChg = mTotalCharges
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPortfolioChg", gModuleName)
+            Throw LANVOVEXError(ex, "GetPortfolioChg", gModuleName)
         End Try
     End Function
 
@@ -72,7 +72,7 @@ Partial Public Class bChargeCalc
             objChargeCalc = New dChargeCalc
             GetNoOfOperationinPeriod = objChargeCalc.GetNoOfOperationinPeriod(pAcno, pStartDate, pEndDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNoOfOperationinPeriod", gModuleName)
+            Throw LANVOVEXError(ex, "GetNoOfOperationinPeriod", gModuleName)
         Finally
             objChargeCalc = Nothing
         End Try
@@ -160,7 +160,7 @@ Partial Public Class bChargeCalc
                 End With
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "FChgForLockerOperation", gModuleName)
+            Throw LANVOVEXError(ex, "FChgForLockerOperation", gModuleName)
         End Try
         FChgForLockerOperation = mTotalCharges
     End Function
@@ -238,7 +238,7 @@ Partial Public Class bChargeCalc
                 End With
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "FChGForInoperativeAC", gModuleName)
+            Throw LANVOVEXError(ex, "FChGForInoperativeAC", gModuleName)
         End Try
         FChGForInoperativeAC = mTotalCharges
     End Function

@@ -557,7 +557,7 @@ Partial Public Class bChargeCalc
             Return Nothing
         Catch ex As Exception
             ' Errors are rethrown wrapped with this function's name and the module name.
-            Throw basGen.VSTLError(ex, "fCalculateChgForAcNo", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "fCalculateChgForAcNo", gModuleName)
         Finally
             ' Drops the data object on every path, including the early exits.
             mRecAcChg = Nothing

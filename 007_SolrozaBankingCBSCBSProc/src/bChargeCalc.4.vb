@@ -159,7 +159,7 @@ NextBranch:
 			
 		Catch ex As Exception
 			
-            Throw VSTLError(ex, "fCalculateChargesForAcClose", gModuleName)
+            Throw LANVOVEXError(ex, "fCalculateChargesForAcClose", gModuleName)
 			
 		Finally
 			
@@ -231,7 +231,7 @@ NextBranch:
             GetAvgBalance = fAvgBal
 		Catch ex As Exception
 			
-			Throw VSTLError(ex, "GetAvgBalance", gModuleName)
+			Throw LANVOVEXError(ex, "GetAvgBalance", gModuleName)
 			
 		Finally
 			
@@ -282,7 +282,7 @@ NextBranch:
 			End If
 			Exit Function
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetMinBalance", gModuleName)
+			Throw LANVOVEXError(ex, "GetMinBalance", gModuleName)
 		Finally
 			objbBalances = Nothing
 			objbAccountMaster = Nothing
@@ -300,7 +300,7 @@ NextBranch:
 			GetLimitBal = objbLimit.GetLimitDetails(pAcNo, pBranchCode, EnumClass.LimitAccessEnum.intReverseLimit, pEndDate)
 			Exit Function
 		Catch ex As Exception
-            Throw VSTLError(ex, "GetLimitBal", gModuleName)
+            Throw LANVOVEXError(ex, "GetLimitBal", gModuleName)
         Finally
             objbLimit = Nothing
 		End Try
@@ -316,7 +316,7 @@ NextBranch:
             FindNoOfCashWithdrawals = objDChargeCalc.FindNoOfCashWithdrawals(pAcNo, CDate(pStDt), CDate(pEndDt))
 			Exit Function
 		Catch ex As Exception
-            Throw VSTLError(ex, "FindNoOfCashWithdrawals", gModuleName)
+            Throw LANVOVEXError(ex, "FindNoOfCashWithdrawals", gModuleName)
 		Finally
 			objDChargeCalc = Nothing
 		End Try
@@ -332,7 +332,7 @@ NextBranch:
             FindNoOfCashDeposits = objDChargeCalc.FindNoOfCashDeposits(pAcNo, CDate(pStDt), CDate(pEndDt))
 			Exit Function
 		Catch ex As Exception
-            Throw VSTLError(ex, "FindNoOfCashDeposits", gModuleName)
+            Throw LANVOVEXError(ex, "FindNoOfCashDeposits", gModuleName)
 		Finally
 			objDChargeCalc = Nothing
 		End Try
@@ -348,7 +348,7 @@ NextBranch:
             FindCashDeposits = objDChargeCalc.FindCashDeposits(pAcNo, CDate(pStDt), CDate(pEndDt), blnIncludeTodayTrn, pIsWithdrawal, pTrnTable)
 			Exit Function
 		Catch ex As Exception
-            Throw VSTLError(ex, "FindNoOfCashDeposits", gModuleName)
+            Throw LANVOVEXError(ex, "FindNoOfCashDeposits", gModuleName)
 		Finally
 			objDChargeCalc = Nothing
 		End Try
@@ -366,7 +366,7 @@ NextBranch:
 			FindInterBranchTrnAmt = objDChargeCalc.GetInterBranchTrnAmt(pAcNo, intBranchCode)
 			Exit Function
 		Catch ex As Exception
-            Throw VSTLError(ex, "FindInterBranchTrnAmt", gModuleName)
+            Throw LANVOVEXError(ex, "FindInterBranchTrnAmt", gModuleName)
 		Finally
 			objDChargeCalc = Nothing
 		End Try
@@ -383,7 +383,7 @@ NextBranch:
 			FindAllNoOfCashWithdrawalEntry = objDChargeCalc.FindAllNoOfWithdrawalsEntry(pAcno, pStartDate, pEndDate, mStrTmptable)
 			Exit Function
 		Catch ex As Exception
-			Throw VSTLError(ex, "FindAllNoOfCashWithdrawalEntry", gModuleName)
+			Throw LANVOVEXError(ex, "FindAllNoOfCashWithdrawalEntry", gModuleName)
 		Finally
 			objDChargeCalc = Nothing
 		End Try
@@ -399,7 +399,7 @@ NextBranch:
             FindAcEntriesInPeriod = objDChargeCalc.FindAcEntriesInPeriod(pAcNo, CDate(pStartDate), CDate(pEndDate), False, "")
 			Exit Function
 		Catch ex As Exception
-            Throw VSTLError(ex, "FindNoOfCashDeposits", gModuleName)
+            Throw LANVOVEXError(ex, "FindNoOfCashDeposits", gModuleName)
 		Finally
 			objDChargeCalc = Nothing
 		End Try
@@ -437,11 +437,11 @@ NextBranch:
             End If
 
             ' The count is narrowed to Short, so a count above 32767 throws and is rethrown
-            ' through VSTLError.
+            ' through LANVOVEXError.
             GetNoOfDaysBelowMinAmt = CShort(objDChargeCalc.GetNoOfDaysBelowMinAmt(pAcNo, MinAmt, CDate(pStartDate), CDate(pEndDate), False, False))
 			Exit Function
 		Catch ex As Exception
-            Throw VSTLError(ex, "GetNoOfDaysBelowMinAmt", gModuleName)
+            Throw LANVOVEXError(ex, "GetNoOfDaysBelowMinAmt", gModuleName)
 		Finally
 			objDChargeCalc = Nothing
 			obAccountMaster = Nothing

@@ -17,7 +17,7 @@ Partial Public Class bChargeCalc
         Dim objActMaster As dAccountMaster
         Try
             ' The total is a Short, so a sum above 32767 raises an overflow, which is rethrown
-            ' through VSTLError.
+            ' through LANVOVEXError.
             Dim intNoOfDaysBelowMinAmt As Short
             Dim dblMinAmt As Decimal
             Dim dblWithbalLimit As Decimal
@@ -85,7 +85,7 @@ Partial Public Class bChargeCalc
             Return intNoOfDaysBelowMinAmt
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNoOfMthsBelowMinAmt", gModuleName)
+            Throw LANVOVEXError(ex, "GetNoOfMthsBelowMinAmt", gModuleName)
         Finally
             objChargeCalc = Nothing
             objActMaster = Nothing
@@ -98,7 +98,7 @@ Partial Public Class bChargeCalc
             objChargeCalc = New dChargeCalc
             GetUnUtilisedLmtForPeriod = objChargeCalc.GetUnUtilLimitForPrd(pAcNo, pBranchCode, pStDt, pEndDt)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnUtilisedLmtForPeriod", gModuleName)
+            Throw LANVOVEXError(ex, "GetUnUtilisedLmtForPeriod", gModuleName)
         Finally
             objChargeCalc = Nothing
         End Try
@@ -143,7 +143,7 @@ Partial Public Class bChargeCalc
             objRst.Columns.Add(New DataColumn("CalcTotalChg", GetType(Decimal)))
             objRst = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "sCreateFinalRs", gModuleName)
+            Throw LANVOVEXError(ex, "sCreateFinalRs", gModuleName)
         End Try
     End Sub
 
@@ -341,7 +341,7 @@ Partial Public Class bChargeCalc
                 End With
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "FChGForFolioEntryLeaves", gModuleName)
+            Throw LANVOVEXError(ex, "FChGForFolioEntryLeaves", gModuleName)
         Finally
             objChargeCalc = Nothing
             objPrntlog = Nothing

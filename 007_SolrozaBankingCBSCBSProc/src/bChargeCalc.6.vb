@@ -114,7 +114,7 @@ Partial Public Class bChargeCalc
             End If
             Return mFinalCharges
         Catch ex As Exception
-            Throw VSTLError(ex, "FChGForCashDeposit", gModuleName)
+            Throw LANVOVEXError(ex, "FChGForCashDeposit", gModuleName)
         End Try
     End Function
     Private Function FChGForCashWithdrawal(ByVal pAcNo As Double, ByVal pAmt As Decimal, ByVal pRsSlab As DataTable, ByVal pStartDt As Object, ByVal pEndDt As Object, ByVal pBaseType As Short, Optional ByVal pChgBaseType As Object = Nothing) As Decimal
@@ -208,7 +208,7 @@ Partial Public Class bChargeCalc
             End If
             Return mFinalCharges
         Catch ex As Exception
-            Throw VSTLError(ex, "FChGForCashWithdrawal", gModuleName)
+            Throw LANVOVEXError(ex, "FChGForCashWithdrawal", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -286,7 +286,7 @@ Partial Public Class bChargeCalc
             End If
             Return mFinalCharges
         Catch ex As Exception
-            Throw VSTLError(ex, "FChGForAllWithdrawal", gModuleName)
+            Throw LANVOVEXError(ex, "FChGForAllWithdrawal", gModuleName)
         End Try
     End Function
 

@@ -146,7 +146,7 @@ CheckTrnChargeExists:
             FChGForDaysBelowMinBal = mCalculatedChg
         Catch ex As Exception
             ' The error is wrapped with the function and module names before it is rethrown.
-            Throw VSTLError(ex, "FChGForDaysBelowMinBal", gModuleName)
+            Throw LANVOVEXError(ex, "FChGForDaysBelowMinBal", gModuleName)
         Finally
             dbObj = Nothing
         End Try
@@ -313,7 +313,7 @@ CheckTrnChargeExists:
             End If
             FChGForMthsBelowMinBal = mCalculatedChg
         Catch ex As Exception
-            Throw VSTLError(ex, "FChGForMthsBelowMinBal", gModuleName)
+            Throw LANVOVEXError(ex, "FChGForMthsBelowMinBal", gModuleName)
         End Try
     End Function
 

@@ -122,7 +122,7 @@ Partial Public Class bChargeCalc
             End If
             Return lAmt
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, cModuleName, gModuleName)
+            Throw basGen.LANVOVEXError(ex, cModuleName, gModuleName)
         End Try
     End Function
 
@@ -208,7 +208,7 @@ Partial Public Class bChargeCalc
             End If
             Return lAmt
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, cModuleName, gModuleName)
+            Throw basGen.LANVOVEXError(ex, cModuleName, gModuleName)
         End Try
     End Function
 
@@ -294,7 +294,7 @@ Partial Public Class bChargeCalc
             End If
             Return lAmt
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, cModuleName, gModuleName)
+            Throw basGen.LANVOVEXError(ex, cModuleName, gModuleName)
         End Try
     End Function
 

@@ -112,7 +112,7 @@ Partial Public Class bChargeCalc
 
             Return mFinalApplCharges
         Catch ex As Exception
-            Throw VSTLError(ex, "FChGForFlat", gModuleName)
+            Throw LANVOVEXError(ex, "FChGForFlat", gModuleName)
         End Try
     End Function
 
@@ -153,7 +153,7 @@ Partial Public Class bChargeCalc
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fFindSlabOnAmt", gModuleName)
+            Throw LANVOVEXError(ex, "fFindSlabOnAmt", gModuleName)
         End Try
     End Function
 

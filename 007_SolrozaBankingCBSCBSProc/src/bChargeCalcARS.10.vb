@@ -130,7 +130,7 @@ ErrLine:
             sSaveDailyTrn = False
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "sSaveDailyTrn", gModuleName)
+            Throw LANVOVEXError(ex, "sSaveDailyTrn", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -176,7 +176,7 @@ ErrLine:
             TrsfToChgPaidDetails = rsPaidCharges
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "TrsfToChgPaidDetails", gModuleName)
+            Throw LANVOVEXError(ex, "TrsfToChgPaidDetails", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -248,7 +248,7 @@ ErrLine:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         End Try
     End Function
     Public Function GetListForChgPaidDtls(ByVal pStartDate As Object, ByVal pEndDate As Object, ByVal pStartBrCode As Integer, ByVal pEndBrCode As Integer, _
@@ -259,7 +259,7 @@ ErrLine:
             GetListForChgPaidDtls = cChargeCalc.fGetListForChgPaidDtls(pStartDate, pEndDate, pStartBrCode, pEndBrCode, pStartAcNo, pEndAcNo)
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForChgPaidDtls", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForChgPaidDtls", gModuleName)
         Finally
             cChargeCalc = Nothing
         End Try
@@ -450,7 +450,7 @@ ErrLine:
 
             Exit Function
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetFunctionType", gModuleName)
+            Throw LANVOVEXError(Ex, "GetFunctionType", gModuleName)
         Finally
             cAc = Nothing
             cChgMas = Nothing

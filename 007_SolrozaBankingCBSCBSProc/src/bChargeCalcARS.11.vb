@@ -167,7 +167,7 @@ Partial Public Class bChargeCalcARS
 
         Catch ex As Exception
             ' Errors are rethrown wrapped with the method and module names.
-            Throw VSTLError(ex, "GetFunTypeForGivenPatnSubPat", gModuleName)
+            Throw LANVOVEXError(ex, "GetFunTypeForGivenPatnSubPat", gModuleName)
         Finally
 
             lAcMaster = Nothing
@@ -430,7 +430,7 @@ Not_applicable_slab_found:
 
         Catch ex As Exception
             ' Errors are rethrown wrapped with the method and module names.
-            Throw VSTLError(ex, "GetRunTimeChgForPatternSubPattern", gModuleName)
+            Throw LANVOVEXError(ex, "GetRunTimeChgForPatternSubPattern", gModuleName)
         Finally
             dcChgCalc = Nothing
             lRS = Nothing

@@ -176,7 +176,7 @@ Partial Public Class bChargeCalcARS
 
         Catch ex As Exception
             ' The wrapped error carries this routine's name and the module name.
-            Throw VSTLError(ex, "TrnChgForFlat", gModuleName)
+            Throw LANVOVEXError(ex, "TrnChgForFlat", gModuleName)
         End Try
 
         ' Every early exit returns 0, because the result is a Decimal that was never set.
@@ -366,7 +366,7 @@ Partial Public Class bChargeCalcARS
             ' TrnChgForFlat.
             CalFlatCharge = Math.Round(CalcFlatCharge, 2)
         Catch ex As Exception
-            Throw VSTLError(ex, "TrnChgForAmtnBT", gModuleName)
+            Throw LANVOVEXError(ex, "TrnChgForAmtnBT", gModuleName)
         End Try
 
         Return CalFlatCharge

@@ -78,7 +78,7 @@ Partial Public Class bChargeCalcARS
 
                             rsAcctype = dDBChargeCalc.GetPatSubPatTypeRule(pPatternNo, CStr(pSubPatNo), pCalcBasis, pPerCent, pDueDay, pFrequency)
                             ' Rows(0) fails on an empty rule table. That exception is caught below
-                            ' and rethrown through VSTLError.
+                            ' and rethrown through LANVOVEXError.
                             pApplyAmtType = CShort(rsAcctype.Rows(0).Item("ApplyAmtType"))
                             pBaseType = CShort(rsAcctype.Rows(0).Item("BaseType"))
                             ' Both ends start at the transaction date. The window actually charged
@@ -215,7 +215,7 @@ Partial Public Class bChargeCalcARS
         Catch ex As Exception
             ' Any failure, including bad casts of the inputs, is rethrown with the method and
             ' module names attached.
-            Throw VSTLError(ex, "TrnChgForAmtTypeOnly", gModuleName)
+            Throw LANVOVEXError(ex, "TrnChgForAmtTypeOnly", gModuleName)
         Finally
             dDBChargeCalc = Nothing
             mCharges = Nothing

@@ -169,7 +169,7 @@ ErrLine:
         Catch ex As Exception
             ' Every failure is rethrown wrapped with the method and module name. Callers never get
             ' a partial result.
-            Throw VSTLError(ex, "TrnChgForBaseTypeOnly", gModuleName)
+            Throw LANVOVEXError(ex, "TrnChgForBaseTypeOnly", gModuleName)
         Finally
             vCalData = Nothing
             objBrGrdChg = Nothing
@@ -182,7 +182,7 @@ ErrLine:
 			' The output table is built here, so the object is usable before any calculation call.
 			sCreateFinalRs()
         Catch ex As Exception
-            Throw VSTLError(ex, "New", gModuleName)
+            Throw LANVOVEXError(ex, "New", gModuleName)
         End Try
 	End Sub
 	
@@ -225,7 +225,7 @@ ErrLine:
             UpdateChgPaidDates = True
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateChgPaidDates", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateChgPaidDates", gModuleName)
         Finally
             objChgCalc = Nothing
             bBrGradeChg = Nothing
@@ -283,7 +283,7 @@ ErrLine:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PrintList", gModuleName)
+            Throw LANVOVEXError(ex, "PrintList", gModuleName)
         End Try
 	End Function
 	
@@ -296,7 +296,7 @@ ErrLine:
 			
 			Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "PrintAcTypeTitle", gModuleName)
+            Throw LANVOVEXError(ex, "PrintAcTypeTitle", gModuleName)
         End Try
 	End Function
 	
@@ -329,7 +329,7 @@ ErrLine:
 			AddRecToPendingCharges = True
 			Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "AddRecToPendingCharges", gModuleName)
+            Throw LANVOVEXError(ex, "AddRecToPendingCharges", gModuleName)
         End Try
 	End Function
 	Public Function GetBaseTypeForPatSubPat(ByVal pPatternNo As String, ByVal pSubPatterNo As String) As EnumClass.ChgApplyAmtTypeEnum
@@ -343,7 +343,7 @@ ErrLine:
 			ApplyAmtType = GetBaseTypeForPatSubPat
 			Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBaseTypeForPatSubPat", gModuleName)
+            Throw LANVOVEXError(ex, "GetBaseTypeForPatSubPat", gModuleName)
         Finally
 			'UPGRADE_NOTE: Object objSubPat may not be destroyed until it is garbage collected. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6E35BFF6-CD74-4B09-9689-3E1A43DF8969"'
 			objSubPat = Nothing
@@ -385,7 +385,7 @@ ErrLine:
             End With
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "FindMinBalCharges", gModuleName)
+            Throw LANVOVEXError(ex, "FindMinBalCharges", gModuleName)
         End Try
 	End Function
 End Class

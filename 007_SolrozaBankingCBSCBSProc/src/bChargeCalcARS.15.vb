@@ -53,7 +53,7 @@ Partial Public Class bChargeCalcARS
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPlAcNoForChg", gModuleName)
+            Throw LANVOVEXError(ex, "GetPlAcNoForChg", gModuleName)
         Finally
             mBrMaster = Nothing 'Object destroyed for Bug
             mData = Nothing
@@ -183,7 +183,7 @@ Partial Public Class bChargeCalcARS
             GetReverseCommOnDailyDeposit = GrandTotal
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetReverseCommOnDailyDeposit", gModuleName)
+            Throw LANVOVEXError(ex, "GetReverseCommOnDailyDeposit", gModuleName)
         Finally
             mData = Nothing
         End Try
@@ -434,7 +434,7 @@ Partial Public Class bChargeCalcARS
             GetRunTimeCommForDailyDep = RoundOff(mGrandTotalComm, 0.05D)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRunTimeCommForDailyDep", gModuleName)
+            Throw LANVOVEXError(ex, "GetRunTimeCommForDailyDep", gModuleName)
         Finally
             mData = Nothing
             mPatSubType = Nothing

@@ -212,7 +212,7 @@ Partial Public Class bChargeCalcARS
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetServiceTaxApplicable", gModuleName)
+            Throw LANVOVEXError(ex, "GetServiceTaxApplicable", gModuleName)
         Finally
             pOutSTaxBreakUp = Replace(LocBreakUp, "¥", pInOutComm_Chg)
             pOutSTaxVoucherInfo = Replace(pOutSTaxVoucherInfo, "¥", pInOutComm_Chg)

@@ -286,7 +286,7 @@ Partial Public Class bChargeCalcARS
             End If
         Catch ex As Exception
             ' The exception is rethrown wrapped with the routine and module names.
-            Throw basGen.VSTLError(ex, cSubModuleName, gModuleName)
+            Throw basGen.LANVOVEXError(ex, cSubModuleName, gModuleName)
         Finally
             ' This runs on every exit, including the early ones and exceptions, so the marker is
             ' always replaced and the total always returned.
@@ -390,7 +390,7 @@ Partial Public Class bChargeCalcARS
             ' The result is always Nothing; callers get their output through side effects.
             Return Nothing
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, cSubModuleName, gModuleName)
+            Throw basGen.LANVOVEXError(ex, cSubModuleName, gModuleName)
         Finally
             ' Only the last table name built is dropped, and only on SQL Server.
             If oChargeCalc.DBType = EnumClass.DataBaseTypeEnum.SQLServer Then

@@ -362,7 +362,7 @@ Partial Public Class bChargeCalcARS
             acmaster = Nothing
             tblAccountEntry = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "CalculateChargesOnMinimumBalanceSPL", gModuleName)
+            Throw LANVOVEXError(ex, "CalculateChargesOnMinimumBalanceSPL", gModuleName)
         End Try
     End Sub
 
@@ -393,7 +393,7 @@ Partial Public Class bChargeCalcARS
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAccountNumberFromACType", gModuleName)
+            Throw LANVOVEXError(ex, "GetAccountNumberFromACType", gModuleName)
         End Try
     End Function
 
@@ -414,7 +414,7 @@ Partial Public Class bChargeCalcARS
             dbaccountData = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAccountBalance", gModuleName)
+            Throw LANVOVEXError(ex, "GetAccountBalance", gModuleName)
         End Try
         Return mWithDrawAccountBalance
     End Function
@@ -532,7 +532,7 @@ Partial Public Class bChargeCalcARS
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FChGForAverageBalance", gModuleName)
+            Throw LANVOVEXError(ex, "FChGForAverageBalance", gModuleName)
         End Try
         Return mChg
     End Function

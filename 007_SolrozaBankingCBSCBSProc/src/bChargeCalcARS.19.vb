@@ -193,7 +193,7 @@ getdef:
             End If
 
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetChgForPatSubPat_ValueFinder", gModuleName)
+            Throw LANVOVEXError(Ex, "GetChgForPatSubPat_ValueFinder", gModuleName)
         Finally
             dChgCalc = Nothing
 
@@ -207,7 +207,7 @@ getdef:
     Private Sub AddToLog(ByVal pFunctionName As String, ByVal pQuery As String)
         Try
         Catch Ex As Exception
-            Throw VSTLError(Ex, "AddToLog", gModuleName)
+            Throw LANVOVEXError(Ex, "AddToLog", gModuleName)
         End Try
 
     End Sub
@@ -250,7 +250,7 @@ getdef:
             End If
 
         Catch Ex As Exception
-            Throw VSTLError(Ex, "CheckFDBalanceForMinimumBalanceCharges", gModuleName)
+            Throw LANVOVEXError(Ex, "CheckFDBalanceForMinimumBalanceCharges", gModuleName)
         Finally
             objaccounttypebr = Nothing
             Obj = Nothing
@@ -344,7 +344,7 @@ getdef:
             Call LvCls.InsertUpdateRecord(rsPendingChg)
 
         Catch Ex As Exception
-            Throw VSTLError(Ex, "ApplyChargesForPartystatement", gModuleName)
+            Throw LANVOVEXError(Ex, "ApplyChargesForPartystatement", gModuleName)
         Finally
             lvobjpdchrgs = Nothing
             LvCls = Nothing
@@ -357,7 +357,7 @@ getdef:
             Dim objchgcal As New dChargeCalc
             Return objchgcal.GetAgentWiseCollectionForPeriod(pAgent, pBranchCode, pfromDate, pToDate)
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetAgentWiseCollectionForPeriod", gModuleName)
+            Throw LANVOVEXError(Ex, "GetAgentWiseCollectionForPeriod", gModuleName)
         Finally
 
         End Try
@@ -371,7 +371,7 @@ getdef:
             GetBrokerageForPeriod = mClass.GetBrokerageForPeriod(pAgent, pBranchCode, pfromDate, pToDate)
 
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetBrokerageForPeriod", gModuleName)
+            Throw LANVOVEXError(Ex, "GetBrokerageForPeriod", gModuleName)
         Finally
         End Try
     End Function
@@ -384,7 +384,7 @@ getdef:
             GetGovtBondDepositForPeriod = mClass.GetGovtBondDepositForPeriod(pBranchCode, pfromDate, pToDate)
 
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetGovtBondDepositForPeriod", gModuleName)
+            Throw LANVOVEXError(Ex, "GetGovtBondDepositForPeriod", gModuleName)
         Finally
         End Try
     End Function
@@ -436,7 +436,7 @@ getdef:
 
 
         Catch Ex As Exception
-            Throw VSTLError(Ex, "sChargesApplayAcWithZeroBal", gModuleName)
+            Throw LANVOVEXError(Ex, "sChargesApplayAcWithZeroBal", gModuleName)
         End Try
 blankproc:
 
@@ -452,7 +452,7 @@ blankproc:
 
             Return lintNoOfChq
         Catch Ex As Exception
-            Throw VSTLError(Ex, "FindNoOfChequeDeposit", gModuleName)
+            Throw LANVOVEXError(Ex, "FindNoOfChequeDeposit", gModuleName)
 
         Finally
             objChgClac = Nothing

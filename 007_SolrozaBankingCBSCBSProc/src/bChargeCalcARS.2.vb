@@ -311,7 +311,7 @@ Exit_For:
             Return Nothing
         Catch ex As Exception
             ' Wraps any failure with the method and module name before rethrowing.
-            Throw VSTLError(ex, "fCalculateChargesForPeriod", gModuleName)
+            Throw LANVOVEXError(ex, "fCalculateChargesForPeriod", gModuleName)
         Finally
             objCharges = Nothing
             objBranches = Nothing

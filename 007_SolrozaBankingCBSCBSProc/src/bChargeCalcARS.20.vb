@@ -116,7 +116,7 @@ Partial Public Class bChargeCalcARS
             End If
             FChGForChequeDeposit = pCharge
         Catch ex As Exception
-            Throw VSTLError(ex, "FChGForChequeDeposit", gModuleName)
+            Throw LANVOVEXError(ex, "FChGForChequeDeposit", gModuleName)
         Finally
         End Try
     End Function
@@ -129,7 +129,7 @@ Partial Public Class bChargeCalcARS
             pRetBalance = pdChgCalc.GetBalanceForCashDepForClgTrans(pAcno)
             Return pRetBalance
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBalanceForCashDepForClgTrans", gModuleName)
+            Throw LANVOVEXError(ex, "GetBalanceForCashDepForClgTrans", gModuleName)
         Finally
             pdChgCalc = Nothing
         End Try
@@ -283,7 +283,7 @@ Partial Public Class bChargeCalcARS
                 End If
             Next
         Catch ex As Exception
-            Throw VSTLError(ex, "GetServicetaxNew", gModuleName)
+            Throw LANVOVEXError(ex, "GetServicetaxNew", gModuleName)
         Finally
             ' The ¥ placeholder in the first voucher entry becomes the commission left after tax
             ' and add-ons were deducted from pInOutComm_Chg. This also runs on every early-exit

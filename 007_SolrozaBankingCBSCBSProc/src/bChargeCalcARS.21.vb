@@ -198,7 +198,7 @@ Partial Public Class bChargeCalcARS
                 Next
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetServicetax", gModuleName)
+            Throw LANVOVEXError(ex, "GetServicetax", gModuleName)
         Finally
             ' This is set in Finally so every normal exit, including the early ones, returns the
             ' running total. With no matching pattern that total is 0.
@@ -216,7 +216,7 @@ Partial Public Class bChargeCalcARS
             FindTotalCashWithdrawals = d1.FindTotalCashWithdrawals(CDec(pAcNo), CDate(pStDt), CDate(pEndDt), mStrTmptable, mAllDebit)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FindTotalCashWithdrawals", gModuleName)
+            Throw LANVOVEXError(ex, "FindTotalCashWithdrawals", gModuleName)
         Finally
             d1 = Nothing
         End Try
@@ -337,7 +337,7 @@ Partial Public Class bChargeCalcARS
 
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "FChGForCashDepositForAmount", gModuleName)
+            Throw LANVOVEXError(ex, "FChGForCashDepositForAmount", gModuleName)
         End Try
     End Function
 
@@ -451,7 +451,7 @@ Partial Public Class bChargeCalcARS
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ApplyChargesForCommitment", gModuleName)
+            Throw LANVOVEXError(ex, "ApplyChargesForCommitment", gModuleName)
         End Try
     End Function
 

@@ -158,7 +158,7 @@ Partial Public Class bChargeCalcARS
 
         Catch ex As Exception
             ' Errors here are logged, not rethrown, so the caller receives 0.
-            VSTLError(ex, NameOf(GetTurnOverCharges), "frmTurnOvercharges")
+            LANVOVEXError(ex, NameOf(GetTurnOverCharges), "frmTurnOvercharges")
         Finally
         End Try
     End Function
@@ -215,7 +215,7 @@ Partial Public Class bChargeCalcARS
                 ApplyChargesForTurnover = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, NameOf(ApplyChargesForTurnover), gModuleName)
+            Throw LANVOVEXError(ex, NameOf(ApplyChargesForTurnover), gModuleName)
         Finally
         End Try
     End Function
@@ -290,7 +290,7 @@ Partial Public Class bChargeCalcARS
             End If
         Catch ex As Exception
 
-            Throw VSTLError(ex, NameOf(GenerateCommitmentCharges), gModuleName)
+            Throw LANVOVEXError(ex, NameOf(GenerateCommitmentCharges), gModuleName)
         Finally
 
         End Try
@@ -324,7 +324,7 @@ Partial Public Class bChargeCalcARS
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "fFindSlabOnAmt", gModuleName)
+            Throw LANVOVEXError(ex, "fFindSlabOnAmt", gModuleName)
         Finally
         End Try
     End Function
@@ -426,7 +426,7 @@ Partial Public Class bChargeCalcARS
             End If
         Catch ex As Exception
 
-            Throw VSTLError(ex, "FChGForAverageBalance", gModuleName)
+            Throw LANVOVEXError(ex, "FChGForAverageBalance", gModuleName)
         Finally
         End Try
     End Function

@@ -92,7 +92,7 @@ Partial Public Class bChargeCalcARS
                    End With
                End If
            Catch ex As Exception
-               Throw basGen.VSTLError(ex, "FChGForInterBranchTrnChg", gModuleName)
+               Throw basGen.LANVOVEXError(ex, "FChGForInterBranchTrnChg", gModuleName)
            End Try
 
        End Function
@@ -226,7 +226,7 @@ Partial Public Class bChargeCalcARS
                    End With
                End If
            Catch ex As Exception
-               Throw basGen.VSTLError(ex, "FChGForMthsBelowMinBalForSingleVch", gModuleName)
+               Throw basGen.LANVOVEXError(ex, "FChGForMthsBelowMinBalForSingleVch", gModuleName)
            End Try
            Return lChg
        End Function

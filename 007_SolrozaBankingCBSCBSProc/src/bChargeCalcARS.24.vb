@@ -125,7 +125,7 @@ Partial Public Class bChargeCalcARS
             End If
             Exit Function
         Catch exc As Exception
-            Throw VSTLError(exc, "FChGForAllWithdrawEntry", gModuleName)
+            Throw LANVOVEXError(exc, "FChGForAllWithdrawEntry", gModuleName)
         End Try
     End Function
 

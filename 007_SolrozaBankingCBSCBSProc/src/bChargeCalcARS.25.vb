@@ -451,7 +451,7 @@ Partial Public Class bChargeCalcARS
             End If
             IsValidForChargesNew = True
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidForChargesNew", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidForChargesNew", gModuleName)
         Finally
             ' Finally also runs on every Exit Function above, so the table is released on each
             ' early rejection.
@@ -487,7 +487,7 @@ Partial Public Class bChargeCalcARS
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IBEntryAllowedForUser", gModuleName)
+            Throw LANVOVEXError(ex, "IBEntryAllowedForUser", gModuleName)
         Finally
             lPassingLevel = Nothing
         End Try
@@ -520,7 +520,7 @@ Partial Public Class bChargeCalcARS
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckInterBrAcExists", gModuleName)
+            Throw LANVOVEXError(ex, "CheckInterBrAcExists", gModuleName)
         End Try
     End Function
 
@@ -546,7 +546,7 @@ Partial Public Class bChargeCalcARS
 
             GetAvgBalanceARS = mAvgBalance
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAvgBalanceARS", gModuleName)
+            Throw LANVOVEXError(ex, "GetAvgBalanceARS", gModuleName)
         Finally
             lChrgCalcData = Nothing
         End Try

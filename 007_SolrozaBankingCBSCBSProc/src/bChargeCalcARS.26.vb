@@ -54,7 +54,7 @@ Partial Public Class bChargeCalcARS
             End If
             GetPortfolioChg = GetPortfolioChg
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPortfolioChg", gModuleName)
+            Throw LANVOVEXError(ex, "GetPortfolioChg", gModuleName)
         End Try
     End Function
 
@@ -65,7 +65,7 @@ Partial Public Class bChargeCalcARS
             GetNoOfOperationinPeriod = dChgCalc.GetNoOfOperationinPeriod(pAcno, pStartDate, pEndDate)
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNoOfOperationinPeriod", gModuleName)
+            Throw LANVOVEXError(ex, "GetNoOfOperationinPeriod", gModuleName)
         Finally
             dChgCalc = Nothing
         End Try
@@ -151,7 +151,7 @@ Partial Public Class bChargeCalcARS
                 End With
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "FChgForLockerOperation", gModuleName)
+            Throw LANVOVEXError(ex, "FChgForLockerOperation", gModuleName)
         End Try
         Return lChargeAmt
     End Function

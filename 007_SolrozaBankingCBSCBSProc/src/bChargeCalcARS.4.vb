@@ -207,7 +207,7 @@ NxtBranchRow:
 			fCalculateChargesForAcClose = mvarAcCloseTotalChg
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "fCalculateChargesForAcClose", gModuleName)
+			Throw LANVOVEXError(ex, "fCalculateChargesForAcClose", gModuleName)
 		Finally
 			mChargesMaster = Nothing
 			mBranchMaster = Nothing
@@ -280,7 +280,7 @@ NxtBranchRow:
 			GetAvgBalance = mvarSumTot
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetAvgBalance", gModuleName)
+			Throw LANVOVEXError(ex, "GetAvgBalance", gModuleName)
 		Finally
 			mBalances = Nothing
 		End Try
@@ -340,7 +340,7 @@ NxtBranchRow:
 			GetMinBalance = mMinBal
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetMinBalance", gModuleName)
+			Throw LANVOVEXError(ex, "GetMinBalance", gModuleName)
 		Finally
 			mBalances = Nothing
 			mAccountMaster = Nothing
@@ -356,7 +356,7 @@ NxtBranchRow:
 			GetLimitBal = mLimitBal
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetLimitBal", gModuleName)
+			Throw LANVOVEXError(ex, "GetLimitBal", gModuleName)
 		Finally
 			mLimitDetails = Nothing
 		End Try
@@ -370,7 +370,7 @@ NxtBranchRow:
 			FindNoOfCashWithdrawals = mChargeCalc.FindNoOfCashWithdrawals(pAcNo, pStDt, pEndDt)
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "FindNoOfCashWithdrawals", gModuleName)
+			Throw LANVOVEXError(ex, "FindNoOfCashWithdrawals", gModuleName)
 		Finally
 			mChargeCalc = Nothing
 		End Try
@@ -384,7 +384,7 @@ NxtBranchRow:
 			FindNoOfCashDeposits = mChargeCalc.FindNoOfCashDeposits(pAcNo, pStDt, pEndDt)
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "FindNoOfCashDeposits", gModuleName)
+			Throw LANVOVEXError(ex, "FindNoOfCashDeposits", gModuleName)
 		Finally
 			mChargeCalc = Nothing
 		End Try
@@ -399,7 +399,7 @@ NxtBranchRow:
 			FindCashDeposits = mChargeCalc.FindCashDeposits(pAcNo, pStDt, pEndDt, blnIncludeTodayTrn, pIsWithdrawal, pTrnTable)
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "FindNoOfCashDeposits", gModuleName)
+			Throw LANVOVEXError(ex, "FindNoOfCashDeposits", gModuleName)
 		Finally
 			mChargeCalc = Nothing
 		End Try
@@ -413,7 +413,7 @@ NxtBranchRow:
 			FindInterBranchTrnAmt = mChargeCalc.GetInterBranchTrnAmt(pAcNo, intBranchCode)
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "FindInterBranchTrnAmt", gModuleName)
+			Throw LANVOVEXError(ex, "FindInterBranchTrnAmt", gModuleName)
 		Finally
 			mChargeCalc = Nothing
 		End Try
@@ -428,7 +428,7 @@ NxtBranchRow:
 			FindAllNoOfCashWithdrawalEntry = mChargeCalc.FindAllNoOfWithdrawalsEntry(pAcno, pStartDate, pEndDate, mStrTmptable)
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "FindAllNoOfCashWithdrawalEntry", gModuleName)
+			Throw LANVOVEXError(ex, "FindAllNoOfCashWithdrawalEntry", gModuleName)
 		Finally
 			mChargeCalc = Nothing
 		End Try
@@ -442,7 +442,7 @@ NxtBranchRow:
 			FindAcEntriesInPeriod = mChargeCalc.FindAcEntriesInPeriod(pAcNo, pStartDate, pEndDate, False, "")
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "FindNoOfCashDeposits", gModuleName)
+			Throw LANVOVEXError(ex, "FindNoOfCashDeposits", gModuleName)
 		Finally
 			mChargeCalc = Nothing
 		End Try
@@ -480,7 +480,7 @@ NxtBranchRow:
 			' CShort throws an overflow if the day count exceeds 32767.
 			GetNoOfDaysBelowMinAmt = CShort(mChareCalc.GetNoOfDaysBelowMinAmt(pAcNo, mMinBal, pStartDate, pEndDate, False, False))
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetNoOfDaysBelowMinAmt", gModuleName)
+			Throw LANVOVEXError(ex, "GetNoOfDaysBelowMinAmt", gModuleName)
 		Finally
 			mChareCalc = Nothing
 			mAccountMaster = Nothing

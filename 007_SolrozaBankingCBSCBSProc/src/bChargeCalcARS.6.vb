@@ -153,7 +153,7 @@ Partial Public Class bChargeCalcARS
         Catch ex As Exception
             ' The error is rethrown wrapped with the function and module names so the failing step
             ' can be identified.
-            Throw VSTLError(ex, "FChGForCashDeposit", gModuleName)
+            Throw LANVOVEXError(ex, "FChGForCashDeposit", gModuleName)
         End Try
     End Function
 
@@ -273,7 +273,7 @@ Partial Public Class bChargeCalcARS
 
             Return pChg
         Catch ex As Exception
-            Throw VSTLError(ex, "FChGForCashWithdrawal", gModuleName)
+            Throw LANVOVEXError(ex, "FChGForCashWithdrawal", gModuleName)
         End Try
     End Function
 
@@ -376,7 +376,7 @@ Partial Public Class bChargeCalcARS
 
             Return pChg
         Catch ex As Exception
-            Throw VSTLError(ex, "FChGForAllWithdrawal", gModuleName)
+            Throw LANVOVEXError(ex, "FChGForAllWithdrawal", gModuleName)
         End Try
     End Function
 

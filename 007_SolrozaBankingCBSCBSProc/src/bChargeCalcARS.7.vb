@@ -125,7 +125,7 @@ Partial Public Class bChargeCalcARS
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FChGForDaysBelowMinBal", gModuleName)
+            Throw LANVOVEXError(ex, "FChGForDaysBelowMinBal", gModuleName)
         Finally
             If objChangeCal Is Nothing = False Then
                 objChangeCal = Nothing
@@ -260,7 +260,7 @@ Partial Public Class bChargeCalcARS
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FChGForMthsBelowMinBal", gModuleName)
+            Throw LANVOVEXError(ex, "FChGForMthsBelowMinBal", gModuleName)
         End Try
         'end of method FChGForMthsBelowMinBal
         Exit Function

@@ -192,8 +192,8 @@ Partial Public Class bChargeCalcARS
             Return lvarChg
 
         Catch ex As Exception
-            ' Errors are rethrown through VSTLError, tagged with the function and module name.
-            Throw VSTLError(ex, "FChGForLimit", gModuleName)
+            ' Errors are rethrown through LANVOVEXError, tagged with the function and module name.
+            Throw LANVOVEXError(ex, "FChGForLimit", gModuleName)
         End Try
 
     End Function
@@ -339,7 +339,7 @@ Partial Public Class bChargeCalcARS
             Return lvarChg
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FChGForUnUtilLimit", gModuleName)
+            Throw LANVOVEXError(ex, "FChGForUnUtilLimit", gModuleName)
         End Try
 
     End Function
@@ -487,7 +487,7 @@ Partial Public Class bChargeCalcARS
             Return lvarChg
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FChGForTransAmount", gModuleName)
+            Throw LANVOVEXError(ex, "FChGForTransAmount", gModuleName)
         End Try
 
     End Function

@@ -111,7 +111,7 @@ Partial Public Class bChargeCalcARS
             '17oct18 ends
             FChGForFlat = vCharge
         Catch ex As Exception
-            Throw VSTLError(ex, "FChGForFlat", gModuleName)
+            Throw LANVOVEXError(ex, "FChGForFlat", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -154,7 +154,7 @@ Partial Public Class bChargeCalcARS
 
             If Not fFound Then fFindSlabOnAmt = -1
         Catch ex As Exception
-            Throw VSTLError(ex, "fFindSlabOnAmt", gModuleName)
+            Throw LANVOVEXError(ex, "fFindSlabOnAmt", gModuleName)
         End Try
     End Function
 
@@ -354,7 +354,7 @@ Partial Public Class bChargeCalcARS
             ' loop leaves none of them saved.
             objChargeCalc.InsertUpdateRecord(rsPendingChg)
         Catch ex As Exception
-            Throw VSTLError(ex, "ApplyCharge", gModuleName)
+            Throw LANVOVEXError(ex, "ApplyCharge", gModuleName)
         Finally
             objDailyTrn = Nothing
             objChargeCalc = Nothing

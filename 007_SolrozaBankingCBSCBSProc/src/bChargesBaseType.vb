@@ -39,7 +39,7 @@ Public Class bChargesBaseType
                 Me.BaseTypeDesc = IIf(IsDBNull(.Rows(0).Item("BaseTypeDesc")), "", .Rows(0).Item("BaseTypeDesc"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -52,7 +52,7 @@ Public Class bChargesBaseType
                 .Rows(0).Item("BaseTypeDesc") = IIf(Me.BaseTypeDesc = "", DBNull.Value, Me.BaseTypeDesc)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -70,7 +70,7 @@ Public Class bChargesBaseType
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             dChargesBaseType = Nothing
         End Try
@@ -98,7 +98,7 @@ Public Class bChargesBaseType
             dChargesBaseType = Nothing
             Return Rtn
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -115,7 +115,7 @@ Public Class bChargesBaseType
                 IsExisting = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsExisting", gModuleName)
+            Throw LANVOVEXError(ex, "IsExisting", gModuleName)
         End Try
     End Function
 
@@ -126,7 +126,7 @@ Public Class bChargesBaseType
 
             Return dChargesBaseType.GetList
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 

@@ -164,7 +164,7 @@ Public Class bChargesMaster
             With rsMain
                 ' Option Strict Off lets the Object returned by IIf narrow to Short and Byte
                 ' here. A column value outside a property's range fails the conversion and is
-                ' rethrown through VSTLError.
+                ' rethrown through LANVOVEXError.
                 ChargesNo = IIf(IsDBNull(.Rows(0).Item("ChargesNo")), 0, .Rows(0).Item("ChargesNo"))
                 Description = IIf(IsDBNull(.Rows(0).Item("Description")), "", .Rows(0).Item("Description"))
                 IsPeriodical = IIf(IsDBNull(.Rows(0).Item("IsPeriodical")), "", .Rows(0).Item("IsPeriodical"))
@@ -180,7 +180,7 @@ Public Class bChargesMaster
             End With
         Catch ex As Exception
 
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
 
         End Try
     End Sub
@@ -210,7 +210,7 @@ Public Class bChargesMaster
             End With
         Catch ex As Exception
 
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
 
         End Try
     End Sub
@@ -232,7 +232,7 @@ Public Class bChargesMaster
             End If
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
 
         Finally
 
@@ -282,7 +282,7 @@ Public Class bChargesMaster
             Return bRetVal
         Catch ex As Exception
 
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 
         Finally
 
@@ -310,7 +310,7 @@ Public Class bChargesMaster
             End If
         Catch ex As Exception
 
-            Throw VSTLError(ex, "IsExisting", gModuleName)
+            Throw LANVOVEXError(ex, "IsExisting", gModuleName)
 
         Finally
 
@@ -341,7 +341,7 @@ Public Class bChargesMaster
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
 
         End Try
         Return bRetVal
@@ -356,7 +356,7 @@ Public Class bChargesMaster
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
 
         Finally
 
@@ -373,7 +373,7 @@ Public Class bChargesMaster
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "AutoNo", gModuleName)
+            Throw LANVOVEXError(ex, "AutoNo", gModuleName)
 
         Finally
 
@@ -423,7 +423,7 @@ Public Class bChargesMaster
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "PassReject", gModuleName)
+            Throw LANVOVEXError(ex, "PassReject", gModuleName)
 
         End Try
     End Function
@@ -436,7 +436,7 @@ Public Class bChargesMaster
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetUnAuthorisedList", gModuleName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedList", gModuleName)
 
         Finally
 
@@ -453,7 +453,7 @@ Public Class bChargesMaster
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetListForGroup", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForGroup", gModuleName)
 
         End Try
     End Function
@@ -630,7 +630,7 @@ Public Class bChargesMaster
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
 
         End Try
     End Sub
@@ -647,7 +647,7 @@ Public Class bChargesMaster
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetCorrectionBatchId", gModuleName)
+            Throw LANVOVEXError(ex, "GetCorrectionBatchId", gModuleName)
 
         End Try
     End Function

@@ -54,7 +54,7 @@ Public Class bChargesPatternMaster
       mvarDescription = nRow("Description")
 
     Catch ex As Exception
-      Throw VSTLError(ex, "FillProperties", gModuleName)
+      Throw LANVOVEXError(ex, "FillProperties", gModuleName)
     End Try
   End Sub
 
@@ -74,7 +74,7 @@ Public Class bChargesPatternMaster
       nRow("Code") = mvarCode
       nRow("Description") = mvarDescription
     Catch ex As Exception
-      Throw VSTLError(ex, "FillRs", gModuleName)
+      Throw LANVOVEXError(ex, "FillRs", gModuleName)
     End Try
   End Sub
 
@@ -88,7 +88,7 @@ Public Class bChargesPatternMaster
         GetRecord = True
       End If
     Catch ex As Exception
-      Throw VSTLError(ex, "GetRecord", gModuleName)
+      Throw LANVOVEXError(ex, "GetRecord", gModuleName)
     Finally
       ds = Nothing
     End Try
@@ -130,7 +130,7 @@ Public Class bChargesPatternMaster
         ADDChangeHistory(9999, "ChargesPatternMaster", "Code", Code, "New Charges Pattern " & Code, Code, 0, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, Code, 0, Nothing, Nothing, 0)
       End If
     Catch ex As Exception
-      Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+      Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
     Finally
       ds = Nothing
     End Try
@@ -143,7 +143,7 @@ Public Class bChargesPatternMaster
       ds = New dChargesPatternMaster
       Return ds.GetList
     Catch ex As Exception
-      Throw VSTLError(ex, "GetList", gModuleName)
+      Throw LANVOVEXError(ex, "GetList", gModuleName)
     Finally
       ds = Nothing
     End Try
@@ -183,7 +183,7 @@ Public Class bChargesPatternMaster
       End If
 
     Catch ex As Exception
-      Throw VSTLError(ex, "RecordChanges", gModuleName)
+      Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
     End Try
   End Sub
 
@@ -192,7 +192,7 @@ Public Class bChargesPatternMaster
     Try
       Return oRunningNumbers.NextNumber(RunningNumbersEnum.CorrectionBatchID)
     Catch ex As Exception
-      Throw VSTLError(ex, "GetCorrectionBatchId", gModuleName)
+      Throw LANVOVEXError(ex, "GetCorrectionBatchId", gModuleName)
     End Try
   End Function
 

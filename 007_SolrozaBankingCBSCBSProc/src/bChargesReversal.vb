@@ -188,7 +188,7 @@ Public Class bChargesReversal
                 Try
                     ' With Option Strict Off, IIf returns Object and the assignment converts it to
                     ' the property type at run time. A value that does not fit raises an
-                    ' exception, which is rethrown through VSTLError.
+                    ' exception, which is rethrown through LANVOVEXError.
                     Auto = IIf(IsDBNull(.Item("Auto")), 0, .Item("Auto"))
                     Branchcode = IIf(IsDBNull(.Item("Branchcode")), 0, .Item("Branchcode"))
                     Batchid = IIf(IsDBNull(.Item("Batchid")), 0, .Item("Batchid"))
@@ -208,7 +208,7 @@ Public Class bChargesReversal
                     Authorised = IIf(IsDBNull(.Item("Authorised")), 0, .Item("Authorised"))
 
                 Catch ex As Exception
-                    Throw VSTLError(ex, "FillProperties", gModuleName)
+                    Throw LANVOVEXError(ex, "FillProperties", gModuleName)
                 End Try
             End With
         End If
@@ -243,7 +243,7 @@ Public Class bChargesReversal
                 .Item("Authorised") = IIf(Authorised = 0, DBNull.Value, Authorised)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -264,14 +264,14 @@ Public Class bChargesReversal
             FillProperties()
             GetRecord = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function GetNextBatchid() As Integer
         Try
             GetNextBatchid = ObjData.GetNextBatchid
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextBatchid", gModuleName)
+            Throw LANVOVEXError(ex, "GetNextBatchid", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -300,7 +300,7 @@ Public Class bChargesReversal
                 FillProperties()
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 End Class

@@ -209,7 +209,7 @@ Public ErrorStr As String
             rsTmp = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
 
     End Sub
@@ -242,7 +242,7 @@ Public ErrorStr As String
             rsTmp = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
 
     End Sub
@@ -267,7 +267,7 @@ Public ErrorStr As String
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -278,7 +278,7 @@ Public ErrorStr As String
             ds = New CBSData.dChargesSubPattern
             IsValidPattern = ds.IsValidPattern(pPatternNo, "")
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidPattern", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidPattern", gModuleName)
         Finally
             ds = Nothing
         End Try
@@ -333,7 +333,7 @@ Public ErrorStr As String
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             ds = Nothing
         End Try
@@ -379,7 +379,7 @@ Public ErrorStr As String
 
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "PassReject", gModuleName)
+            Throw LANVOVEXError(ex, "PassReject", gModuleName)
         End Try
     End Function
 
@@ -390,7 +390,7 @@ Public ErrorStr As String
             ds = New CBSData.dChargesSubPattern
             GetUnAuthorisedList = ds.GetUnAuthorisedList()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedList", gModuleName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedList", gModuleName)
         Finally
             ds = Nothing
         End Try
@@ -404,7 +404,7 @@ Public ErrorStr As String
             GetListForPatternNos = ds.GetListForPatternNos()
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForPatternNos", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForPatternNos", gModuleName)
         Finally
             ds = Nothing
         End Try
@@ -417,7 +417,7 @@ Public ErrorStr As String
             GetListForPatternNosDesc = ds.GetListForPatternNosDesc()
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForPatternNosDesc", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForPatternNosDesc", gModuleName)
         Finally
             ds = Nothing
         End Try
@@ -431,7 +431,7 @@ Public ErrorStr As String
             GetDataForPatternNos = ds.GetDATAForPatternNos(pPatternNo)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDataForPatternNos", gModuleName)
+            Throw LANVOVEXError(ex, "GetDataForPatternNos", gModuleName)
         Finally
             ds = Nothing
         End Try
@@ -445,7 +445,7 @@ Public ErrorStr As String
             GetSubPatListForPatternNos = ds.GetSubPatListForPatternNos(pPatternNo)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSubPatListForPatternNos", gModuleName)
+            Throw LANVOVEXError(ex, "GetSubPatListForPatternNos", gModuleName)
         Finally
             ds = Nothing
         End Try
@@ -474,7 +474,7 @@ Public ErrorStr As String
             GetSubPatternListForAcMst = ds.GetSubPatternListForAcMst(BrGrade, pChgGrp)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSubPatternListForAcMst", gModuleName)
+            Throw LANVOVEXError(ex, "GetSubPatternListForAcMst", gModuleName)
         Finally
             ds = Nothing
             objBranch = Nothing
@@ -506,7 +506,7 @@ Public ErrorStr As String
             GetSubPatternListForTrn = ds.GetSubPatternListForTrn(BrGrade, pChgGrp)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSubPatternListForTrn", gModuleName)
+            Throw LANVOVEXError(ex, "GetSubPatternListForTrn", gModuleName)
         Finally
             ds = Nothing
             objBranch = Nothing
@@ -546,7 +546,7 @@ Public ErrorStr As String
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsExisting", gModuleName)
+            Throw LANVOVEXError(ex, "IsExisting", gModuleName)
         End Try
     End Function
 
@@ -557,7 +557,7 @@ Public ErrorStr As String
             ds = New CBSData.dChargesSubPattern
             GetListByChargeId = ds.GetListByChargeId(pChargeId, pBranchId, pAcType, pCurrencyCode, pCheckBankPara)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByChargeId", gModuleName)
+            Throw LANVOVEXError(ex, "GetListByChargeId", gModuleName)
         Finally
             ds = Nothing
         End Try
@@ -570,7 +570,7 @@ Public ErrorStr As String
             ds = New CBSData.dChargesSubPattern
             GetBaseTypeForPatSubPat = ds.GetBaseTypeForPatSubPat(pPatternNo, pSubPatterNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBaseTypeForPatSubPat", gModuleName)
+            Throw LANVOVEXError(ex, "GetBaseTypeForPatSubPat", gModuleName)
         Finally
             ds = Nothing
         End Try
@@ -581,7 +581,7 @@ Public ErrorStr As String
             ds = New CBSData.dChargesSubPattern
             GetList = ds.GetList()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             ds = Nothing
         End Try
@@ -752,7 +752,7 @@ Public ErrorStr As String
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
     End Sub
 
@@ -763,7 +763,7 @@ Public ErrorStr As String
             ' catch rethrows it with this method's name.
             GetCorrectionBatchID = CInt(objRun.NextNumber(RunningNumbersEnum.CorrectionBatchId))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCorrectionBatchId", gModuleName)
+            Throw LANVOVEXError(ex, "GetCorrectionBatchId", gModuleName)
         End Try
     End Function
 #End Region

@@ -42,7 +42,7 @@ Public Class bChargesSubPatternMaster : Inherits BusinessCommon
 			
 			
 		Catch exc As Exception
-			Throw VSTLError(exc, "FillProperties", gModuleName)
+			Throw LANVOVEXError(exc, "FillProperties", gModuleName)
 		Finally
 		End Try
 	End Sub
@@ -58,7 +58,7 @@ Public Class bChargesSubPatternMaster : Inherits BusinessCommon
 				
 			End With
 		Catch exc As Exception
-			Throw VSTLError(exc, "FillRs", gModuleName)
+			Throw LANVOVEXError(exc, "FillRs", gModuleName)
 		End Try
 	End Sub
 	
@@ -77,7 +77,7 @@ Public Class bChargesSubPatternMaster : Inherits BusinessCommon
 			End If
 			
 		Catch exc As Exception
-			Throw VSTLError(exc, "GetRecord", gModuleName)
+			Throw LANVOVEXError(exc, "GetRecord", gModuleName)
 		Finally
 			obj = Nothing
 		End Try
@@ -108,7 +108,7 @@ Public Class bChargesSubPatternMaster : Inherits BusinessCommon
 			InsertUpdateRecord = obj.InsertUpdateRecord(rsMain)
 			
 		Catch exc As Exception
-			Throw VSTLError(exc, "InsertUpdateRecord", gModuleName)
+			Throw LANVOVEXError(exc, "InsertUpdateRecord", gModuleName)
 		Finally
 			obj = Nothing
 		End Try
@@ -133,7 +133,7 @@ Public Class bChargesSubPatternMaster : Inherits BusinessCommon
 				IsExisting = True
 			End If
 		Catch exc As Exception
-			Throw VSTLError(exc, "IsExisting", gModuleName)
+			Throw LANVOVEXError(exc, "IsExisting", gModuleName)
 		Finally
 		End Try
 		
@@ -160,7 +160,7 @@ Public Class bChargesSubPatternMaster : Inherits BusinessCommon
 			End If
 			
 		Catch exc As Exception
-			Throw VSTLError(exc, "IsValid", gModuleName)
+			Throw LANVOVEXError(exc, "IsValid", gModuleName)
 		Finally
 		End Try
 	End Function
@@ -173,7 +173,7 @@ Public Class bChargesSubPatternMaster : Inherits BusinessCommon
 			GetList = obj.GetList()
 			
 		Catch exc As Exception
-			Throw VSTLError(exc, "GetList", gModuleName)
+			Throw LANVOVEXError(exc, "GetList", gModuleName)
 		Finally
 		End Try
 	End Function

@@ -5,7 +5,7 @@ Imports Solroza.Banking.CBS.CBSData
 Imports Solroza.Banking.CBS.Enums
 Imports Solroza.Banking.CBS.Enums.EnumClass
 Imports Solroza.Banking.CBS.DBCommon
-Imports Solroza.Banking.CBS.BusinessCommon
+Imports Solroza.Banking.CBS.CBSProc.BusinessCommon
 
 
 ''' <summary>
@@ -15,7 +15,7 @@ Imports Solroza.Banking.CBS.BusinessCommon
 Public Class bChargesSubPatternSTaxMst
     Inherits BusinessCommon
     ''' <summary>
-    ''' Passed to VSTLError so rethrown errors name this class.
+    ''' Passed to LANVOVEXError so rethrown errors name this class.
     ''' </summary>
     Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bChargesSubPatternSTaxMst"
 
@@ -89,7 +89,7 @@ Public Class bChargesSubPatternSTaxMst
         Try
             With rsMain
                 ' Only the first row is used. An empty table makes Rows(0) throw, and the error is
-                ' rethrown through VSTLError.
+                ' rethrown through LANVOVEXError.
                 ChargesPatNo = IIf(IsDBNull(.Rows(0)("ChargesPatNo")), "", .Rows(0)("ChargesPatNo"))
                 ChargesSubPatNo = IIf(IsDBNull(.Rows(0)("ChargesSubPatNo")), "", .Rows(0)("ChargesSubPatNo"))
                 STaxCode = IIf(IsDBNull(.Rows(0)("STaxCode")), 0, .Rows(0)("STaxCode"))
@@ -100,7 +100,7 @@ Public Class bChargesSubPatternSTaxMst
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -121,7 +121,7 @@ Public Class bChargesSubPatternSTaxMst
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -145,7 +145,7 @@ Public Class bChargesSubPatternSTaxMst
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             rsData = Nothing
         End Try
@@ -188,7 +188,7 @@ Public Class bChargesSubPatternSTaxMst
             rsData = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             rsData = Nothing
         End Try
@@ -216,7 +216,7 @@ Public Class bChargesSubPatternSTaxMst
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillOtherProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillOtherProperties", gModuleName)
         Finally
             rsTaxMaster = Nothing
             rsSTPatterns = Nothing
@@ -316,7 +316,7 @@ Public Class bChargesSubPatternSTaxMst
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
     End Sub
 
@@ -329,7 +329,7 @@ Public Class bChargesSubPatternSTaxMst
             GetCorrectionBatchID = rsRunNo.NextNumber(RunningNumbersEnum.CorrectionBatchID)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCorrectionBatchId", gModuleName)
+            Throw LANVOVEXError(ex, "GetCorrectionBatchId", gModuleName)
         End Try
     End Function
 

@@ -300,7 +300,7 @@ Public Class bChargesSubPatternSlab : Inherits BusinessCommon
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -337,7 +337,7 @@ Public Class bChargesSubPatternSlab : Inherits BusinessCommon
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -360,7 +360,7 @@ Public Class bChargesSubPatternSlab : Inherits BusinessCommon
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -372,7 +372,7 @@ Public Class bChargesSubPatternSlab : Inherits BusinessCommon
             objData = New dChargesSubPatternSlab()
             Return objData.GetEmptySlab()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -384,7 +384,7 @@ Public Class bChargesSubPatternSlab : Inherits BusinessCommon
             objData = New dChargesSubPatternSlab()
             Return objData.AutoNo()
         Catch ex As Exception
-            Throw VSTLError(ex, "AutoNo", gModuleName)
+            Throw LANVOVEXError(ex, "AutoNo", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -441,7 +441,7 @@ Public Class bChargesSubPatternSlab : Inherits BusinessCommon
             InsertUpdateRecord = objData.InsertUpdateRecord(rsMain)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -487,7 +487,7 @@ Public Class bChargesSubPatternSlab : Inherits BusinessCommon
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PassReject", gModuleName)
+            Throw LANVOVEXError(ex, "PassReject", gModuleName)
         End Try
 
     End Function
@@ -507,7 +507,7 @@ Public Class bChargesSubPatternSlab : Inherits BusinessCommon
             Me.mvarAppliedSlabs = pAppliedSlabs
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "LetAppliedSlabs", gModuleName)
+            Throw LANVOVEXError(ex, "LetAppliedSlabs", gModuleName)
         End Try
     End Function
 
@@ -550,7 +550,7 @@ Public Class bChargesSubPatternSlab : Inherits BusinessCommon
 
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAppliedSlabs", gModuleName)
+            Throw LANVOVEXError(ex, "GetAppliedSlabs", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -632,7 +632,7 @@ Public Class bChargesSubPatternSlab : Inherits BusinessCommon
             rsMain = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateSlabs", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateSlabs", gModuleName)
         End Try
     End Function
 #End Region

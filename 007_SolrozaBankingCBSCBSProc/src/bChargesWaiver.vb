@@ -6,7 +6,7 @@ Imports Solroza.Banking.CBS.Enums
 Imports Solroza.Banking.CBS.Enums.EnumClass
 Imports Solroza.Banking.CBS.Enums.EnumCharges
 Imports Solroza.Banking.CBS.DBCommon
-Imports Solroza.Banking.CBS.BusinessCommon
+Imports Solroza.Banking.CBS.CBSProc.BusinessCommon
 
 ''' <summary>
 ''' Business object for one charge waiver row of an account. It loads by AutoID or by account,
@@ -121,7 +121,7 @@ Public Class bChargesWaiver
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -143,7 +143,7 @@ Public Class bChargesWaiver
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -160,7 +160,7 @@ Public Class bChargesWaiver
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             rsData = Nothing
         End Try
@@ -192,7 +192,7 @@ Public Class bChargesWaiver
             FillRs()
             InsertUpdateRecord = rsData.InsertUpdateRecord(rsMain)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             rsData = Nothing
         End Try
@@ -235,7 +235,7 @@ Public Class bChargesWaiver
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         End Try
     End Function
 
@@ -246,7 +246,7 @@ Public Class bChargesWaiver
             rsData = New dChargesWaiver
 
             ' CDate throws for DBNull or for text that is not a date. That error is rethrown
-            ' through VSTLError.
+            ' through LANVOVEXError.
             rsMain = rsData.GetRecordByAcno_ChgType_Date(dblAcNo, CDate(vTrnDate), iChgType)
             ' With no matching row the function returns False and the properties keep their
             ' previous values.
@@ -255,7 +255,7 @@ Public Class bChargesWaiver
                 FillProperties()
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAcno_ChgType_Date", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByAcno_ChgType_Date", gModuleName)
         Finally
             rsData = Nothing
         End Try

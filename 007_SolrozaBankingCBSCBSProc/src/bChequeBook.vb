@@ -326,7 +326,7 @@ Public Class bChequeBook
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     Private Sub FillRs()
@@ -363,7 +363,7 @@ Public Class bChequeBook
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -383,7 +383,7 @@ Public Class bChequeBook
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             db = Nothing
         End Try
@@ -403,7 +403,7 @@ Public Class bChequeBook
                 GetRecordForTransaction = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForTransaction", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordForTransaction", gModuleName)
         Finally
             db = Nothing
         End Try
@@ -571,7 +571,7 @@ Public Class bChequeBook
             InsertUpdateRecord = Result
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -611,7 +611,7 @@ Public Class bChequeBook
             GetList = rsMain
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             db = Nothing
         End Try
@@ -637,7 +637,7 @@ Public Class bChequeBook
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkPaid", gModuleName)
+            Throw LANVOVEXError(ex, "MarkPaid", gModuleName)
         End Try
     End Function
 
@@ -715,7 +715,7 @@ Public Class bChequeBook
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         Finally
             objChequeBook = Nothing
         End Try
@@ -763,7 +763,7 @@ Public Class bChequeBook
                 If mvarFewUsedPgFound = True Then Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidDeleteChqBook", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidDeleteChqBook", gModuleName)
         Finally
             objChequeBook = Nothing
         End Try
@@ -802,7 +802,7 @@ Public Class bChequeBook
             blnReject = False
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Pass", gModuleName)
+            Throw LANVOVEXError(ex, "Pass", gModuleName)
         End Try
     End Function
     Public Function Reject(ByVal BranchID As Integer) As Boolean
@@ -831,7 +831,7 @@ Public Class bChequeBook
             blnReject = False
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Reject", gModuleName)
+            Throw LANVOVEXError(ex, "Reject", gModuleName)
         End Try
     End Function
 
@@ -908,7 +908,7 @@ Public Class bChequeBook
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidAccount", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidAccount", gModuleName)
         Finally
             objAccount = Nothing
         End Try
@@ -929,7 +929,7 @@ Public Class bChequeBook
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAlphaSeriesList", gModuleName)
+            Throw LANVOVEXError(ex, "GetAlphaSeriesList", gModuleName)
         Finally
             db = Nothing
         End Try
@@ -945,7 +945,7 @@ Public Class bChequeBook
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetValidChequeBookList", gModuleName)
+            Throw LANVOVEXError(ex, "GetValidChequeBookList", gModuleName)
         Finally
             db = Nothing
         End Try
@@ -1006,7 +1006,7 @@ Public Class bChequeBook
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListOfAcnoByChqno", gModuleName)
+            Throw LANVOVEXError(ex, "GetListOfAcnoByChqno", gModuleName)
         Finally
             db = Nothing
         End Try
@@ -1052,7 +1052,7 @@ Public Class bChequeBook
             Next rsR
             Return rsLisToDeleteChqBk
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToDeleteChequeBook", gModuleName)
+            Throw LANVOVEXError(ex, "GetListToDeleteChequeBook", gModuleName)
         End Try
     End Function
     Public Function ChequeStatusMarking(ByVal pInd As Int16, ByVal pAcNo As Double, ByVal pChequeNo As Integer, ByVal pChequeAlpha As String) As Boolean
@@ -1088,7 +1088,7 @@ Public Class bChequeBook
                 ChequeStatusMarking = db.InsertUpdateRecord(rsBook)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "ChequeStatusMarking", gModuleName)
+            Throw LANVOVEXError(ex, "ChequeStatusMarking", gModuleName)
         Finally
             rsBook = Nothing
             db = Nothing
@@ -1108,7 +1108,7 @@ Public Class bChequeBook
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListOfAllAccountNoByChqno", gModuleName)
+            Throw LANVOVEXError(ex, "GetListOfAllAccountNoByChqno", gModuleName)
         Finally
             db = Nothing
         End Try
@@ -1123,7 +1123,7 @@ Public Class bChequeBook
 
             Return rsLisToIssue
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForChequeBookPrinting", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForChequeBookPrinting", gModuleName)
         Finally
             db = Nothing
         End Try
@@ -1158,7 +1158,7 @@ Public Class bChequeBook
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateChequeBookPrintStatus", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateChequeBookPrintStatus", gModuleName)
         Finally
             db = Nothing
         End Try
@@ -1173,7 +1173,7 @@ Public Class bChequeBook
             Return db.UpdateMinBalanceInAcMst(pAcno, mChqtype)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateMinBalanceInAcMst", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateMinBalanceInAcMst", gModuleName)
         End Try
 
     End Function
@@ -1218,7 +1218,7 @@ Public Class bChequeBook
 
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidChequeNumber", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidChequeNumber", gModuleName)
         End Try
     End Function
     Public Function GetRecordForStopPayTrn(ByRef lngBranchCode As Integer, ByRef dblAcNo As Double, ByRef pChequeNumber As Integer, Optional ByRef sQuery As String = "") As Boolean
@@ -1237,7 +1237,7 @@ Public Class bChequeBook
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForChequeBookPrinting", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForChequeBookPrinting", gModuleName)
         Finally
             db = Nothing
             rsMain = Nothing

@@ -173,7 +173,7 @@ Public Class bChequeBookDeleteHistory
 
                 ' With Option Strict Off, the late-bound result is narrowed to Short here, so a
                 ' stored value outside the Short range raises an overflow that is rethrown through
-                ' VSTLError.
+                ' LANVOVEXError.
                 Pages = IIf(IsDBNull(.Rows(0)("Pages")), 0, .Rows(0)("Pages"))
 
                 Series = IIf(IsDBNull(.Rows(0)("Series")), "", .Rows(0)("Series"))
@@ -194,7 +194,7 @@ Public Class bChequeBookDeleteHistory
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -242,7 +242,7 @@ Public Class bChequeBookDeleteHistory
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -264,7 +264,7 @@ Public Class bChequeBookDeleteHistory
             rsTemp = Nothing
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -296,7 +296,7 @@ Public Class bChequeBookDeleteHistory
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 
         End Try
     End Function

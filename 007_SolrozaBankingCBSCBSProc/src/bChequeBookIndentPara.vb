@@ -104,7 +104,7 @@ Public Class bChequeBookIndentPara
 
     ''' <summary>
     ''' BranchGrade, Pages and ChequeType are read without a DBNull check, so a null in any of
-    ''' them throws and is rethrown through VSTLError. Other numeric nulls become 0 and text
+    ''' them throws and is rethrown through LANVOVEXError. Other numeric nulls become 0 and text
     ''' nulls become "".
     ''' </summary>
     Private Sub FillProperties()
@@ -123,7 +123,7 @@ Public Class bChequeBookIndentPara
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -145,7 +145,7 @@ Public Class bChequeBookIndentPara
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -172,7 +172,7 @@ Public Class bChequeBookIndentPara
 
             Return blnReturnValue
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -204,7 +204,7 @@ Public Class bChequeBookIndentPara
 
             Return blnReturnValue
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -216,7 +216,7 @@ Public Class bChequeBookIndentPara
             Return objData.GetBranchGrade
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBranchGrade", gModuleName)
+            Throw LANVOVEXError(ex, "GetBranchGrade", gModuleName)
         End Try
     End Function
 

@@ -232,7 +232,7 @@ Partial Public Class bChequeBookIndentTrn
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -269,7 +269,7 @@ Partial Public Class bChequeBookIndentTrn
                 .Rows(0)("EntryReason") = IIf(mvarEntryReason = "", DBNull.Value, mvarEntryReason)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -296,7 +296,7 @@ Partial Public Class bChequeBookIndentTrn
 
             Return blnReturnValue
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByAuto", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -330,7 +330,7 @@ Partial Public Class bChequeBookIndentTrn
 
             Return blnReturnValue
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -397,7 +397,7 @@ Partial Public Class bChequeBookIndentTrn
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CreateNewStockIndent", gModuleName)
+            Throw LANVOVEXError(ex, "CreateNewStockIndent", gModuleName)
         End Try
     End Function
 

@@ -202,7 +202,7 @@ Public Class bChequeBookNotAllowAcMst
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -226,7 +226,7 @@ Public Class bChequeBookNotAllowAcMst
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAcNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByAcNo", gModuleName)
         End Try
 
     End Function
@@ -235,7 +235,7 @@ Public Class bChequeBookNotAllowAcMst
         Try
             Return New CBSData.dChequeBookNotAllowAcMst().CheckAcNoExist(AcNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckAcNoExist", gModuleName)
+            Throw LANVOVEXError(ex, "CheckAcNoExist", gModuleName)
         End Try
     End Function
 
@@ -247,7 +247,7 @@ Public Class bChequeBookNotAllowAcMst
             Return New CBSData.dChequeBookNotAllowAcMst().GetListForUnAuthorisedMarkEntries(BranchCode)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForUnAuthorisedMarkEntries", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForUnAuthorisedMarkEntries", gModuleName)
         End Try
     End Function
 
@@ -258,7 +258,7 @@ Public Class bChequeBookNotAllowAcMst
         Try
             Return New CBSData.dChequeBookNotAllowAcMst().GetListForUnAuthorisedEntries(pBranchCode, pSpr)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForUnAuthorisedEntries", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForUnAuthorisedEntries", gModuleName)
         End Try
     End Function
 
@@ -269,7 +269,7 @@ Public Class bChequeBookNotAllowAcMst
             Return New CBSData.dChequeBookNotAllowAcMst().GetListForUnAuthorisedUnMarkEntries(BranchCode)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForUnAuthorisedUnMarkEntries", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForUnAuthorisedUnMarkEntries", gModuleName)
         End Try
     End Function
 
@@ -297,7 +297,7 @@ Public Class bChequeBookNotAllowAcMst
             rsRow.Item("Authorised") = IIf(Authorised <= 0, DBNull.Value, Authorised)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRS", gModuleName)
+            Throw LANVOVEXError(ex, "FillRS", gModuleName)
         End Try
     End Sub
 
@@ -322,7 +322,7 @@ Public Class bChequeBookNotAllowAcMst
             Authorised = IIf(IsDBNull(rsRow.Item("Authorised")), 0, rsRow.Item("Authorised"))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -357,7 +357,7 @@ Public Class bChequeBookNotAllowAcMst
             obj = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -367,7 +367,7 @@ Public Class bChequeBookNotAllowAcMst
             Return New CBSData.dChequeBookNotAllowAcMst().GetList(BranchCode)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 
@@ -386,7 +386,7 @@ Public Class bChequeBookNotAllowAcMst
             Return InsertUpdateRecord(DataUpdateEnum.Append)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Mark", gModuleName)
+            Throw LANVOVEXError(ex, "Mark", gModuleName)
         End Try
     End Function
 
@@ -404,7 +404,7 @@ Public Class bChequeBookNotAllowAcMst
             Return InsertUpdateRecord(DataUpdateEnum.Update)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UnMark", gModuleName)
+            Throw LANVOVEXError(ex, "UnMark", gModuleName)
         End Try
     End Function
 
@@ -426,7 +426,7 @@ Public Class bChequeBookNotAllowAcMst
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         Finally
             objAcMst = Nothing
         End Try
@@ -480,7 +480,7 @@ Public Class bChequeBookNotAllowAcMst
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Pass", gModuleName)
+            Throw LANVOVEXError(ex, "Pass", gModuleName)
         Finally
             objChMst = Nothing
         End Try
@@ -523,7 +523,7 @@ Public Class bChequeBookNotAllowAcMst
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Reject", gModuleName)
+            Throw LANVOVEXError(ex, "Reject", gModuleName)
         Finally
             objChMst = Nothing
         End Try

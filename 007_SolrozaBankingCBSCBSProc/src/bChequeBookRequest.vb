@@ -1,7 +1,7 @@
 ''' <summary>
 ''' Business object for one cheque-book request. It keeps the loaded DataTable in rsMain and maps it
 ''' to and from typed properties. Loading, saving, deleting and listing are all handled by
-''' CBSData.dChequeBookRequest, and any failure is rethrown through VSTLError with the method name.
+''' CBSData.dChequeBookRequest, and any failure is rethrown through LANVOVEXError with the method name.
 ''' </summary>
 Public Class bChequeBookRequest
     Inherits BusinessCommon
@@ -277,7 +277,7 @@ Public Class bChequeBookRequest
 
             ObjRecordset = Nothing
         Catch exc As Exception
-            Throw VSTLError(exc, "FillProperties", gModuleName)
+            Throw LANVOVEXError(exc, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -338,7 +338,7 @@ Public Class bChequeBookRequest
 
             ObjRecordset = Nothing
         Catch exc As Exception
-            Throw VSTLError(exc, "FillRs", gModuleName)
+            Throw LANVOVEXError(exc, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -364,7 +364,7 @@ Public Class bChequeBookRequest
                 GetRecord = True
             End If
         Catch exc As Exception
-            Throw VSTLError(exc, "GetRecord", gModuleName)
+            Throw LANVOVEXError(exc, "GetRecord", gModuleName)
         Finally
             ObjChequeBookRequest = Nothing
         End Try
@@ -415,7 +415,7 @@ Public Class bChequeBookRequest
 
             End If
         Catch exc As Exception
-            Throw VSTLError(exc, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(exc, "InsertUpdateRecord", gModuleName)
         Finally
             ObjChequeBookRequest = Nothing
         End Try
@@ -432,7 +432,7 @@ Public Class bChequeBookRequest
 
 
         Catch exc As Exception
-            Throw VSTLError(exc, "GetList", gModuleName)
+            Throw LANVOVEXError(exc, "GetList", gModuleName)
         Finally
             ObjChequeBookRequest = Nothing
         End Try
@@ -451,7 +451,7 @@ Public Class bChequeBookRequest
             GetNextAutoNo = ObjChequeBookRequest.GetNextAutoNo()
 
         Catch exc As Exception
-            Throw VSTLError(exc, "GetList", gModuleName)
+            Throw LANVOVEXError(exc, "GetList", gModuleName)
         Finally
             ObjChequeBookRequest = Nothing
         End Try
@@ -467,7 +467,7 @@ Public Class bChequeBookRequest
             GetUnAuthorisedList = ObjChequeBookRequest.GetUnAuthorisedList(pBranchCode, pGetCondition, pSpr)
 
         Catch exc As Exception
-            Throw VSTLError(exc, "GetUnAuthorisedList", gModuleName)
+            Throw LANVOVEXError(exc, "GetUnAuthorisedList", gModuleName)
         End Try
     End Function
 
@@ -481,7 +481,7 @@ Public Class bChequeBookRequest
             DeleteChequeBookRequest = ObjChequeBookRequest.DeleteChequeBookRequest(iAuto)
 
         Catch exc As Exception
-            Throw VSTLError(exc, "DeleteChequeBookRequest", gModuleName)
+            Throw LANVOVEXError(exc, "DeleteChequeBookRequest", gModuleName)
         End Try
     End Function
 
@@ -496,7 +496,7 @@ Public Class bChequeBookRequest
             GetChequeDataForAscii = ObjChequeBookRequest.GetChequeDataForAscii(BaseType, pFromBranchCode, pToBranchCode)
 
         Catch exc As Exception
-            Throw VSTLError(exc, "GetChequeDataForAscii", gModuleName)
+            Throw LANVOVEXError(exc, "GetChequeDataForAscii", gModuleName)
         End Try
     End Function
 

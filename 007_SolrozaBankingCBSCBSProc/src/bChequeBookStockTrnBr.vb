@@ -394,7 +394,7 @@ Public Class bChequeBookStockTrnBr
                 ChequeType = IIf(IsDBNull(.Rows(0)("ChequeType")), 0, .Rows(0)("ChequeType"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -437,7 +437,7 @@ Public Class bChequeBookStockTrnBr
                 .Rows(0)("ChequeType") = IIf(ChequeType = 0, DBNull.Value, ChequeType)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -454,7 +454,7 @@ Public Class bChequeBookStockTrnBr
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             objChqBkD = Nothing
         End Try
@@ -484,7 +484,7 @@ Public Class bChequeBookStockTrnBr
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             objChqBkD = Nothing
         End Try
@@ -496,7 +496,7 @@ Public Class bChequeBookStockTrnBr
             GetAvailableSeriesForIssue = objChqBkD.GetAvailableSeriesForIssue(lgBranchId, intPages, lgUserId, pCurrencyCode)
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAvailableSeriesForIssue", gModuleName)
+            Throw LANVOVEXError(ex, "GetAvailableSeriesForIssue", gModuleName)
         Finally
             objChqBkD = Nothing
         End Try
@@ -519,7 +519,7 @@ Public Class bChequeBookStockTrnBr
             MarkChequeBookForTeller = objChqBkStD.InsertUpdateRecord(rsIssueToTeller)
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkChequeBookForTeller", gModuleName)
+            Throw LANVOVEXError(ex, "MarkChequeBookForTeller", gModuleName)
         Finally
             objChqBkStD = Nothing
         End Try
@@ -649,7 +649,7 @@ UpdateBranchLastChqNo:
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkChequeBookForCustomer", gModuleName)
+            Throw LANVOVEXError(ex, "MarkChequeBookForCustomer", gModuleName)
         Finally
             objChqBkSumm = Nothing
             objChqBkStD = Nothing
@@ -663,7 +663,7 @@ UpdateBranchLastChqNo:
             GetListForCustomerDespatchAutho = objCustChq.GetListForCustomerDespatchAuthoForBr_Teller(lgBranchId, lgUserId, pSpr)
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForCustomerDespatchAutho", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForCustomerDespatchAutho", gModuleName)
         Finally
             objCustChq = Nothing
         End Try
@@ -675,7 +675,7 @@ UpdateBranchLastChqNo:
             GetListForCustomerDespatchAuthoIssue = objCustChq.GetListForCustomerDespatchAuthoForBrIssue(lgBranchId, lgUserId, pSpr)
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForCustomerDespatchAutho", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForCustomerDespatchAutho", gModuleName)
         Finally
             objCustChq = Nothing
         End Try
@@ -921,7 +921,7 @@ UpdateBranchLastChqNo:
             PassRejectForCustomerDespatch = blnRetVal
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "PassRejectForCustomerDespatch", gModuleName)
+            Throw LANVOVEXError(ex, "PassRejectForCustomerDespatch", gModuleName)
         Finally
             rsBrIssue = Nothing
             rsCustChq = Nothing
@@ -941,7 +941,7 @@ UpdateBranchLastChqNo:
             GetSeriesListToMarkReturnByTellerToBr = objChqBkD.GetSeriesListToMarkReturnByTellerToBr(lgBranchId, lgUserId, intPages, pCurrencyCode)
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSeriesListToMarkReturnByTellerToBr", gModuleName)
+            Throw LANVOVEXError(ex, "GetSeriesListToMarkReturnByTellerToBr", gModuleName)
         Finally
             objChqBkD = Nothing
         End Try
@@ -972,7 +972,7 @@ UpdateBranchLastChqNo:
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkReturnChqBookFromTeller", gModuleName)
+            Throw LANVOVEXError(ex, "MarkReturnChqBookFromTeller", gModuleName)
         Finally
             objChqBkD = Nothing
         End Try
@@ -1007,7 +1007,7 @@ UpdateBranchLastChqNo:
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkReturnToHO", gModuleName)
+            Throw LANVOVEXError(ex, "MarkReturnToHO", gModuleName)
         Finally
             objInwardChqBk = Nothing
             objChqBkStD = Nothing
@@ -1028,7 +1028,7 @@ UpdateBranchLastChqNo:
             End If
             Return blnRetVal
         Catch ex As Exception
-            Throw VSTLError(ex, "isValidIssueToTellerMain", gModuleName)
+            Throw LANVOVEXError(ex, "isValidIssueToTellerMain", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -1059,7 +1059,7 @@ UpdateBranchLastChqNo:
                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0248") & "|"
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "isValidTellerID", gModuleName)
+            Throw LANVOVEXError(ex, "isValidTellerID", gModuleName)
         Finally
             objUsers = Nothing
         End Try
@@ -1091,7 +1091,7 @@ UpdateBranchLastChqNo:
             End If
             Return blnRetVal
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidIssueToTellerDtl", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidIssueToTellerDtl", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -1142,7 +1142,7 @@ UpdateBranchLastChqNo:
             End If
             Return blnRetVal
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidIssueToCustomerDtl", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidIssueToCustomerDtl", gModuleName)
         End Try
     End Function
 
@@ -1174,7 +1174,7 @@ UpdateBranchLastChqNo:
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "isTellerIssuePossible", gModuleName)
+            Throw LANVOVEXError(ex, "isTellerIssuePossible", gModuleName)
         Finally
             rsChqStock = Nothing
             objChqBkStD = Nothing
@@ -1200,7 +1200,7 @@ UpdateBranchLastChqNo:
             End If
             Return blnRetVal
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidIssueToCustomerMain", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidIssueToCustomerMain", gModuleName)
         Finally
         End Try
     End Function
@@ -1239,7 +1239,7 @@ UpdateBranchLastChqNo:
                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0171") & "|"
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidAccount", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidAccount", gModuleName)
         Finally
             objAccount = Nothing
         End Try
@@ -1266,7 +1266,7 @@ UpdateBranchLastChqNo:
         Catch ex As Exception
             ErrorStr = ErrorStr & ex.Message
             ValidStartNo = False
-            Throw VSTLError(ex, "ValidStartNo", gModuleName)
+            Throw LANVOVEXError(ex, "ValidStartNo", gModuleName)
         Finally
             objBankParam = Nothing
         End Try
@@ -1323,7 +1323,7 @@ UpdateBranchLastChqNo:
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "isCustomerIssuePossible", gModuleName)
+            Throw LANVOVEXError(ex, "isCustomerIssuePossible", gModuleName)
         Finally
             objChq = Nothing
             objChqBkStD = Nothing
@@ -1351,7 +1351,7 @@ UpdateBranchLastChqNo:
             errorMsg = objChgCalc.ErrorStr
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "getChequeBookIssueChgs", gModuleName)
+            Throw LANVOVEXError(ex, "getChequeBookIssueChgs", gModuleName)
         Finally
             objChgCalc = Nothing
         End Try
@@ -1372,7 +1372,7 @@ UpdateBranchLastChqNo:
             getChequeBookPostageChgs = objChgCalc.GetRunTimeChgForPatternSubPattern((dblAcNo), ChargesEnum.enuChqBookPostage, strPatNo, strSubPatNo, dblLPLAc, lgTotalLeafs, pPages, 0, False, False, 0, pOutServiceTax, pOutServTaxInfo, pOutServiceTaxVouchInfo, 0, False, pNoofBook, 0)
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "getChequeBookPostageChgs", gModuleName)
+            Throw LANVOVEXError(ex, "getChequeBookPostageChgs", gModuleName)
         Finally
             objChgCalc = Nothing
         End Try
@@ -1409,7 +1409,7 @@ UpdateBranchLastChqNo:
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "IsBalanceShort", gModuleName)
+            Throw LANVOVEXError(ex, "IsBalanceShort", gModuleName)
         Finally
             objAc = Nothing
         End Try
@@ -1502,7 +1502,7 @@ UpdateBranchLastChqNo:
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateChargesVouchers", gModuleName)
+            Throw LANVOVEXError(ex, "GenerateChargesVouchers", gModuleName)
         Finally
             objDT = Nothing
         End Try
@@ -1541,7 +1541,7 @@ UpdateBranchLastChqNo:
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "IsBalAvailableForChg", gModuleName)
+            Throw LANVOVEXError(ex, "IsBalAvailableForChg", gModuleName)
         Finally
             objDT = Nothing
         End Try
@@ -1583,7 +1583,7 @@ UpdateBranchLastChqNo:
             BalanceAvailForChqBkChg = True
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "BalanceAvailForChqBkChg", gModuleName)
+            Throw LANVOVEXError(ex, "BalanceAvailForChqBkChg", gModuleName)
         Finally
             objAc = Nothing
             objBnkParam = Nothing
@@ -1619,7 +1619,7 @@ UpdateBranchLastChqNo:
             MarkPendingChgForChqBkChg = True
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkPendingChgForChqBkChg", gModuleName)
+            Throw LANVOVEXError(ex, "MarkPendingChgForChqBkChg", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -1640,7 +1640,7 @@ UpdateBranchLastChqNo:
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "getWaivedCharges", gModuleName)
+            Throw LANVOVEXError(ex, "getWaivedCharges", gModuleName)
         Finally
             objChgWaiver = Nothing
         End Try
@@ -1652,7 +1652,7 @@ UpdateBranchLastChqNo:
             GetListForAcknowledgement = objDispatchDetail.GetListForAcknowledgement(vrDispatchDate, lgBranchId)
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAcknowledgement", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForAcknowledgement", gModuleName)
         Finally
             objDispatchDetail = Nothing
         End Try
@@ -1664,7 +1664,7 @@ UpdateBranchLastChqNo:
             MarkAcknowledgement = objDispatchDetail.MarkAcknowledgement(strAutoNos)
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkAcknowledgement", gModuleName)
+            Throw LANVOVEXError(ex, "MarkAcknowledgement", gModuleName)
         Finally
             objDispatchDetail = Nothing
         End Try
@@ -1680,7 +1680,7 @@ UpdateBranchLastChqNo:
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUniqueRecordByParam", gModuleName)
+            Throw LANVOVEXError(ex, "GetUniqueRecordByParam", gModuleName)
         Finally
             objChqBk = Nothing
         End Try
@@ -1716,7 +1716,7 @@ UpdateBranchLastChqNo:
                 MarkUnMarkChequeBookDelete = InsertUpdateRecord(DataUpdateEnum.enuEditData)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkUnMarkChequeBookDelete", gModuleName)
+            Throw LANVOVEXError(ex, "MarkUnMarkChequeBookDelete", gModuleName)
         Finally
         End Try
     End Function
@@ -1757,7 +1757,7 @@ UpdateBranchLastChqNo:
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkLostAtBranchLevel", gModuleName)
+            Throw LANVOVEXError(ex, "MarkLostAtBranchLevel", gModuleName)
         Finally
             objChqBkSD = Nothing
             rsMarkLost = Nothing
@@ -1811,7 +1811,7 @@ UpdateBranchLastChqNo:
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "PassRejectForLostEntry", gModuleName)
+            Throw LANVOVEXError(ex, "PassRejectForLostEntry", gModuleName)
         Finally
             objChqBkSD = Nothing
             rsLostTrn = Nothing
@@ -1824,7 +1824,7 @@ UpdateBranchLastChqNo:
             GetAvailableSeriesForLostEntry = objChqBkD.GetAvailableSeriesForLostEntry(intPages, lgBranchId)
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAvailableSeriesForLostEntry", gModuleName)
+            Throw LANVOVEXError(ex, "GetAvailableSeriesForLostEntry", gModuleName)
         Finally
             objChqBkD = Nothing
         End Try
@@ -1858,7 +1858,7 @@ UpdateBranchLastChqNo:
             End With
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkAsLooseChequeBook", gModuleName)
+            Throw LANVOVEXError(ex, "MarkAsLooseChequeBook", gModuleName)
         Finally
             objChqBkStD = Nothing
             objChqBkDStHO = Nothing
@@ -1909,7 +1909,7 @@ UpdateBranchLastChqNo:
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidForLooseCheque", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidForLooseCheque", gModuleName)
         Finally
             rsChqStock = Nothing
             objChqBkStD = Nothing
@@ -1977,7 +1977,7 @@ UpdateBranchLastChqNo:
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "PassRejectForLooseCheque", gModuleName)
+            Throw LANVOVEXError(ex, "PassRejectForLooseCheque", gModuleName)
         Finally
             objChqBkStBrD = Nothing
             objChqBkStHOD = Nothing
@@ -1998,7 +1998,7 @@ UpdateBranchLastChqNo:
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForTransaction", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordForTransaction", gModuleName)
         Finally
             objChequeBook = Nothing
         End Try
@@ -2025,7 +2025,7 @@ UpdateBranchLastChqNo:
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "IsStockAvailForLost", gModuleName)
+            Throw LANVOVEXError(ex, "IsStockAvailForLost", gModuleName)
         Finally
             objChequeBook = Nothing
             rsStock = Nothing
@@ -2062,7 +2062,7 @@ UpdateBranchLastChqNo:
             End If
             Return blnRetVal
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidForLostDtl", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidForLostDtl", gModuleName)
         Finally
         End Try
     End Function
@@ -2084,7 +2084,7 @@ UpdateBranchLastChqNo:
             GetRecordForDeletionMarking = True
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForDeletionMarking", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordForDeletionMarking", gModuleName)
         Finally
             objChqBkD = Nothing
         End Try
@@ -2142,7 +2142,7 @@ UpdateBranchLastChqNo:
             Next
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "ApplyServiceTaxLog", gModuleName)
+            Throw LANVOVEXError(ex, "ApplyServiceTaxLog", gModuleName)
         Finally
             objSTaxApplyLogD = Nothing
             objServiceTaxApplyLog = Nothing
@@ -2195,7 +2195,7 @@ UpdateBranchLastChqNo:
             Next
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "ApplyServiceTaxLog", gModuleName)
+            Throw LANVOVEXError(ex, "ApplyServiceTaxLog", gModuleName)
         Finally
             objSTaxApplyLogD = Nothing
             objServiceTaxApplyLog = Nothing
@@ -2274,7 +2274,7 @@ UpdateBranchLastChqNo:
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GeneratePostageChargesVouchers", gModuleName)
+            Throw LANVOVEXError(ex, "GeneratePostageChargesVouchers", gModuleName)
         Finally
             objDT = Nothing
         End Try

@@ -312,7 +312,7 @@ Public Class bChequeBookStockTrnHO
 				ChequeType = IIf(IsDBNull(.Rows(0).Item("ChequeType")), 0, .Rows(0).Item("ChequeType"))
 			End With
 		Catch ex As Exception
-			Throw VSTLError(ex, "FillProperties", gModuleName)
+			Throw LANVOVEXError(ex, "FillProperties", gModuleName)
 		End Try
 	End Sub
 	
@@ -347,7 +347,7 @@ Public Class bChequeBookStockTrnHO
 				.Rows(0).Item("ChequeType") = IIf(ChequeType = 0, DBNull.Value, ChequeType)
 			End With
 		Catch ex As Exception
-			Throw VSTLError(ex, "FillRs", gModuleName)
+			Throw LANVOVEXError(ex, "FillRs", gModuleName)
 		End Try
 	End Sub
 	
@@ -363,7 +363,7 @@ Public Class bChequeBookStockTrnHO
 				GetRecord = True
 			End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetRecord", gModuleName)
+			Throw LANVOVEXError(ex, "GetRecord", gModuleName)
 		Finally
 			rData = Nothing
 		End Try
@@ -394,7 +394,7 @@ Public Class bChequeBookStockTrnHO
 			InsertUpdateRecord = rData.InsertUpdateRecord(rsMain)
 			rData = Nothing
 		Catch ex As Exception
-			Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+			Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 		End Try
 	End Function
 	
@@ -412,7 +412,7 @@ Public Class bChequeBookStockTrnHO
 				GetAvailableSeriesForIssue = rsStockCheck
 			End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetAvailableSeriesForIssue", gModuleName)
+			Throw LANVOVEXError(ex, "GetAvailableSeriesForIssue", gModuleName)
 		End Try
 	End Function
 	
@@ -474,7 +474,7 @@ Public Class bChequeBookStockTrnHO
 			End If
 			'------------------------------------------------------
 		Catch ex As Exception
-			Throw VSTLError(ex, "MakeBranchQueueTrn", gModuleName)
+			Throw LANVOVEXError(ex, "MakeBranchQueueTrn", gModuleName)
 		Finally
 			bBrInwChq = Nothing
 			bData = Nothing
@@ -490,7 +490,7 @@ Public Class bChequeBookStockTrnHO
 			bData = New Solroza.Banking.CBS.CBSData.dChequeBookStockTrnHO
 			GetListForDespatchAutho = bData.GetListForDespatchAutho
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetListForDespatchAutho", gModuleName)
+			Throw LANVOVEXError(ex, "GetListForDespatchAutho", gModuleName)
 		Finally
 			bData = Nothing
 		End Try
@@ -609,7 +609,7 @@ Public Class bChequeBookStockTrnHO
 			PassRejectDespatch = blnUpdateSucceed
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "PassRejectDespatch", gModuleName)
+			Throw LANVOVEXError(ex, "PassRejectDespatch", gModuleName)
 		End Try
 	End Function
 	
@@ -679,7 +679,7 @@ Public Class bChequeBookStockTrnHO
 			End If
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "MakeEntryInCustomerQueue", gModuleName)
+			Throw LANVOVEXError(ex, "MakeEntryInCustomerQueue", gModuleName)
 		Finally
 			MakeEntryInCustomerQueue = blnSuccess
 			bBrCustChqTrn = Nothing
@@ -838,7 +838,7 @@ Public Class bChequeBookStockTrnHO
 			PassRejectForCustomerDespatch = blnSucceed
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "PassRejectForCustomerDespatch", gModuleName)
+			Throw LANVOVEXError(ex, "PassRejectForCustomerDespatch", gModuleName)
 		Finally
 			rsList = Nothing
 			bCustBrInwChq = Nothing
@@ -857,7 +857,7 @@ Public Class bChequeBookStockTrnHO
 			rs = rDespatchAutho.GetListForCustomerDespatchAuthoHO
 			GetListForCustomerDespatchAutho = rs
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetListForCustomerDespatchAutho", gModuleName)
+			Throw LANVOVEXError(ex, "GetListForCustomerDespatchAutho", gModuleName)
 		Finally
 			rs = Nothing
 			rDespatchAutho = Nothing
@@ -917,7 +917,7 @@ Public Class bChequeBookStockTrnHO
 			End If
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "MarkLostAtHOLevel", gModuleName)
+			Throw LANVOVEXError(ex, "MarkLostAtHOLevel", gModuleName)
 		Finally
 			rData = Nothing
 			rs = Nothing
@@ -932,7 +932,7 @@ Public Class bChequeBookStockTrnHO
 			rData = New Solroza.Banking.CBS.CBSData.dChequeBookStockTrnHO
 			GetSeriesListForLostATHOLevel = rData.GetAvailableSeriesForLostEntry(intPages, lgBranchId, blnHOInventory)
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetSeriesListForLostATHOLevel", gModuleName)
+			Throw LANVOVEXError(ex, "GetSeriesListForLostATHOLevel", gModuleName)
 		Finally
 			rData = Nothing
 		End Try
@@ -992,7 +992,7 @@ Public Class bChequeBookStockTrnHO
 				PassRejectForLostEntry = blnUpdateSucceed
 			End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "PassRejectForLostEntry", gModuleName)
+			Throw LANVOVEXError(ex, "PassRejectForLostEntry", gModuleName)
 		Finally
 			rData = Nothing
 			rsList = Nothing
@@ -1007,7 +1007,7 @@ Public Class bChequeBookStockTrnHO
 			rData = New Solroza.Banking.CBS.CBSData.dChequeBookStockTrnHO
 			GetTotalIssuedBooks = rData.GetTotalIssuedBooks(intPages, lgBranchId)
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetTotalIssuedBooks", gModuleName)
+			Throw LANVOVEXError(ex, "GetTotalIssuedBooks", gModuleName)
 		Finally
 			rData = Nothing
 		End Try
@@ -1032,7 +1032,7 @@ Public Class bChequeBookStockTrnHO
 				End If
 			End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "IsValidIssueToBranchMain", gModuleName)
+			Throw LANVOVEXError(ex, "IsValidIssueToBranchMain", gModuleName)
 		Finally
 			bBankParameters = Nothing
 		End Try
@@ -1081,7 +1081,7 @@ Public Class bChequeBookStockTrnHO
 			End If
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "IsValidIssueToBranchDtl", gModuleName)
+			Throw LANVOVEXError(ex, "IsValidIssueToBranchDtl", gModuleName)
 		End Try
 	End Function
 	
@@ -1124,7 +1124,7 @@ Public Class bChequeBookStockTrnHO
 			ChequeBookIssueCharges = getChequeBookIssueChgs(Acno, lngNoOfBooks * Pages, dblID)
 			CheqBkIssuedWaivedCharges = getWaivedCharges(Acno, vrWD, 5, ChequeBookIssueCharges)
 		Catch ex As Exception
-			Throw VSTLError(ex, "IsValidIssueToCustomerDtl", gModuleName)
+			Throw LANVOVEXError(ex, "IsValidIssueToCustomerDtl", gModuleName)
 		End Try
 	End Function
 	
@@ -1156,7 +1156,7 @@ Public Class bChequeBookStockTrnHO
 				End If
 			End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "isValidBranch", gModuleName)
+			Throw LANVOVEXError(ex, "isValidBranch", gModuleName)
 		Finally
 			bBrMaster = Nothing
 		End Try
@@ -1176,7 +1176,7 @@ Public Class bChequeBookStockTrnHO
 				ErrorStr = ErrorStr & errStr
 			End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "ValidStartNo", gModuleName)
+			Throw LANVOVEXError(ex, "ValidStartNo", gModuleName)
 		Finally
 			iBus = Nothing
 		End Try
@@ -1211,7 +1211,7 @@ Public Class bChequeBookStockTrnHO
 				isBranchIssuePossible = False
 			End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "isBranchIssuePossible", gModuleName)
+			Throw LANVOVEXError(ex, "isBranchIssuePossible", gModuleName)
 		Finally
 			rsStockCheck = Nothing
 			rStock = Nothing
@@ -1267,7 +1267,7 @@ Public Class bChequeBookStockTrnHO
 				isCustomerIssuePossible = False
 			End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "isCustomerIssuePossible", gModuleName)
+			Throw LANVOVEXError(ex, "isCustomerIssuePossible", gModuleName)
 		Finally
 			rsStockCheck = Nothing
 			rStock = Nothing
@@ -1290,7 +1290,7 @@ Public Class bChequeBookStockTrnHO
 			End If
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "IsValidIssueToCustomerMain", gModuleName)
+			Throw LANVOVEXError(ex, "IsValidIssueToCustomerMain", gModuleName)
 		End Try
 	End Function
 	
@@ -1324,7 +1324,7 @@ Public Class bChequeBookStockTrnHO
 				ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0171") & "|"
 			End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "IsValidAccount", gModuleName)
+			Throw LANVOVEXError(ex, "IsValidAccount", gModuleName)
 		Finally
 			bAc = Nothing
 		End Try
@@ -1360,7 +1360,7 @@ Public Class bChequeBookStockTrnHO
 					getChequeBookIssueChgs = bChrgCalc.TrnChgForBaseTypeOnly(dblAcNo, iBranchCode, strParticulars, 5, lgTotalLeafs, vrWD, dblPLAcNo)
 			End Select
 		Catch ex As Exception
-			Throw VSTLError(ex, "getChequeBookIssueChgs", gModuleName)
+			Throw LANVOVEXError(ex, "getChequeBookIssueChgs", gModuleName)
 		Finally
 			bChrgCalc = Nothing
 		End Try
@@ -1391,7 +1391,7 @@ Public Class bChequeBookStockTrnHO
 				End With
 			End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "IsBalanceShort", gModuleName)
+			Throw LANVOVEXError(ex, "IsBalanceShort", gModuleName)
 		Finally
 			bAc = Nothing
 		End Try
@@ -1477,7 +1477,7 @@ Public Class bChequeBookStockTrnHO
 			GenerateChargesVouchers = True
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "GenerateChargesVouchers", gModuleName)
+			Throw LANVOVEXError(ex, "GenerateChargesVouchers", gModuleName)
 		Finally
 			bPendingChg = Nothing
 			trnData = Nothing
@@ -1499,7 +1499,7 @@ Public Class bChequeBookStockTrnHO
 				End If
 			End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "getWaivedCharges", gModuleName)
+			Throw LANVOVEXError(ex, "getWaivedCharges", gModuleName)
 		Finally
 			bWaivedCharges = Nothing
 		End Try
@@ -1513,7 +1513,7 @@ Public Class bChequeBookStockTrnHO
 			bchk = New Solroza.Banking.CBS.CBSData.dChequeBookStockTrnHO
 			GetListForAcknowledgement = bchk.GetListForAcknowledgement(vrDispatchDate, lgBranchId)
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetListForAcknowledgement", gModuleName)
+			Throw LANVOVEXError(ex, "GetListForAcknowledgement", gModuleName)
 		Finally
 			bchk = Nothing
 		End Try
@@ -1527,7 +1527,7 @@ Public Class bChequeBookStockTrnHO
 			bAck = New Solroza.Banking.CBS.CBSData.dChequeBookStockTrnHO
 			MarkAcknowledgement = bAck.MarkAcknowledgement(strAutoNos)
 		Catch ex As Exception
-			Throw VSTLError(ex, "MarkAcknowledgement", gModuleName)
+			Throw LANVOVEXError(ex, "MarkAcknowledgement", gModuleName)
 		Finally
 			bAck = Nothing
 		End Try
@@ -1545,7 +1545,7 @@ Public Class bChequeBookStockTrnHO
 				Return True
 			End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "MarkAcknowledgement", gModuleName)
+			Throw LANVOVEXError(ex, "MarkAcknowledgement", gModuleName)
 		Finally
 			bchequebookstock = Nothing
 		End Try
@@ -1573,7 +1573,7 @@ Public Class bChequeBookStockTrnHO
 				blnResult = InsertUpdateRecord(iBizEnums.EnumClass.DataUpdateEnum.Update_Renamed)
 			End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "MarkUnMarkChequeBookDelete", gModuleName)
+			Throw LANVOVEXError(ex, "MarkUnMarkChequeBookDelete", gModuleName)
 		End Try
 		Return blnResult
 	End Function
@@ -1589,7 +1589,7 @@ Public Class bChequeBookStockTrnHO
 			End If
 			IsValidForLostMain = isValidBranch
 		Catch ex As Exception
-			Throw VSTLError(ex, "IsValidForLostMain", gModuleName)
+			Throw LANVOVEXError(ex, "IsValidForLostMain", gModuleName)
 		End Try
 	End Function
 	
@@ -1633,7 +1633,7 @@ Public Class bChequeBookStockTrnHO
 			End If
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "IsValidForLostDtl", gModuleName)
+			Throw LANVOVEXError(ex, "IsValidForLostDtl", gModuleName)
 		End Try
 	End Function
 	
@@ -1660,7 +1660,7 @@ Public Class bChequeBookStockTrnHO
 			End If
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "IsStockAvailForLost", gModuleName)
+			Throw LANVOVEXError(ex, "IsStockAvailForLost", gModuleName)
 		Finally
 			bLostEntry = Nothing
 			rsStockCheck = Nothing
@@ -1682,7 +1682,7 @@ Public Class bChequeBookStockTrnHO
 				Return True
 			End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetRecordForDeletionMarking", gModuleName)
+			Throw LANVOVEXError(ex, "GetRecordForDeletionMarking", gModuleName)
 		Finally
 			rsList = Nothing
 		End Try

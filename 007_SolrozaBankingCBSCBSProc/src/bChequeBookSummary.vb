@@ -7,7 +7,7 @@ Public Class bChequeBookSummary
     Inherits BusinessCommon
 
     ''' <summary>
-    ''' Module name passed to VSTLError to identify where an error came from.
+    ''' Module name passed to LANVOVEXError to identify where an error came from.
     ''' </summary>
     Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bChequeBookSummary"
 
@@ -162,9 +162,9 @@ Public Class bChequeBookSummary
                 D5 = CInt(IIf(IsDBNull(.Rows(0)("D5")), 0, .Rows(0)("D5")))
             End With
         Catch ex As Exception
-            ' Errors are rethrown through VSTLError with the method and module names, so callers
+            ' Errors are rethrown through LANVOVEXError with the method and module names, so callers
             ' get one wrapped exception type.
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -199,7 +199,7 @@ Public Class bChequeBookSummary
                 .Rows(0)("D5") = IIf(D5 = 0, System.DBNull.Value, D5)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -228,7 +228,7 @@ Public Class bChequeBookSummary
 
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             lClsChequeBookSummaryData = Nothing
         End Try
@@ -276,7 +276,7 @@ Public Class bChequeBookSummary
             Return InsertUpdateRecord
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             lClsChequeBkSummary = Nothing
         End Try
@@ -322,7 +322,7 @@ Public Class bChequeBookSummary
             End If
             Return lblnExists
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateSummarisedPosition", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateSummarisedPosition", gModuleName)
         End Try
     End Function
 End Class

@@ -165,7 +165,7 @@ Public Class bRDOtherDet
 
         Catch expError As Exception
             'Raise the error to the parent
-            Throw VSTLError(expError, "FillProperties", g_modName)
+            Throw LANVOVEXError(expError, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -198,7 +198,7 @@ Public Class bRDOtherDet
             dtTemp.Rows(0)("Opr") = IIf(Opr = 0, DBNull.Value, Opr)
         Catch expError As Exception
             'Raise the error to the parent
-            Throw VSTLError(expError, "FillRs", g_modName)
+            Throw LANVOVEXError(expError, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -226,7 +226,7 @@ Public Class bRDOtherDet
             Exit Function
         Catch expError As Exception
             'Raise the error to the parent
-            Throw VSTLError(expError, "GetRecord", g_modName)
+            Throw LANVOVEXError(expError, "GetRecord", g_modName)
         Finally
             dRDOtherDet = Nothing
         End Try
@@ -235,7 +235,7 @@ Public Class bRDOtherDet
     ''' <summary>
     ''' In any mode but NEW_RECORD, this writes into the row loaded by the last successful
     ''' GetRecord. If rsMain still has no rows, FillRs fails on Rows(0) and the error is raised
-    ''' through VSTLError.
+    ''' through LANVOVEXError.
     ''' </summary>
     Public Function InsertUpdateRecord(ByRef UpdateMode As Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum) As Boolean
         Dim dRDOtherDet As New Solroza.Banking.CBS.CBSData.dRDOtherDet
@@ -258,7 +258,7 @@ Public Class bRDOtherDet
             InsertUpdateRecord = blnSuccessful
         Catch expError As Exception
             'Raise the error to the parent
-            Throw VSTLError(expError, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(expError, "InsertUpdateRecord", g_modName)
         Finally
             dRDOtherDet = Nothing
         End Try
@@ -381,7 +381,7 @@ Public Class bDailyAsciiImpLog
 
         Catch expError As Exception
             'Raise the error to the parent
-            Throw VSTLError(expError, "FillProperties", g_modName)
+            Throw LANVOVEXError(expError, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -409,7 +409,7 @@ Public Class bDailyAsciiImpLog
             dtTemp.Rows(0)("Operator") = IIf(Operator_Renamed = 0, DBNull.Value, Operator_Renamed)
         Catch expError As Exception
             'Raise the error to the parent
-            Throw VSTLError(expError, "FillRs", g_modName)
+            Throw LANVOVEXError(expError, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -436,7 +436,7 @@ Public Class bDailyAsciiImpLog
             dClass = Nothing
         Catch expError As Exception
             'Raise the error to the parent
-            Throw VSTLError(expError, "GetRecord", g_modName)
+            Throw LANVOVEXError(expError, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -466,7 +466,7 @@ Public Class bDailyAsciiImpLog
 
         Catch expError As Exception
             'Raise the error to the parent
-            Throw VSTLError(expError, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(expError, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 

@@ -6,7 +6,7 @@ Public Class bChequePaid
     Inherits BusinessCommon
 
     ''' <summary>
-    ''' Module name passed to VSTLError to identify where an error came from.
+    ''' Module name passed to LANVOVEXError to identify where an error came from.
     ''' </summary>
     Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bChequePaid"
 
@@ -81,7 +81,7 @@ Public Class bChequePaid
                 PaidDate = IIf(IsDBNull(.Rows(0)("PaidDate")), System.DBNull.Value, .Rows(0)("PaidDate"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -103,7 +103,7 @@ Public Class bChequePaid
                 .Rows(0)("PaidDate") = IIf(IsNothing(PaidDate), System.DBNull.Value, PaidDate)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -139,7 +139,7 @@ Public Class bChequePaid
 
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             lClsChequePaidData = Nothing
         End Try
@@ -178,7 +178,7 @@ Public Class bChequePaid
             Return InsertUpdateRecord
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             lClsChequePaid = Nothing
         End Try
@@ -192,11 +192,11 @@ Public Class bChequePaid
 
             lClsChequePaidData = New CBSData.dChequePaid
             ' pPaidDate must convert to a Date. A DBNull value fails CDate, and the error is
-            ' rethrown through VSTLError.
+            ' rethrown through LANVOVEXError.
             Return lClsChequePaidData.DeleteChequePaidRecord(pAcNo, pChequeNo, CDate(pPaidDate), pChequeAlpha)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteChequePaidRecord", gModuleName)
+            Throw LANVOVEXError(ex, "DeleteChequePaidRecord", gModuleName)
         Finally
             lClsChequePaidData = Nothing
         End Try

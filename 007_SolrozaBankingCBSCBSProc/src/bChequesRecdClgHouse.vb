@@ -12,7 +12,7 @@ Imports Solroza.Banking.CBS.Enums
 Public Class bChequesRecdClgHouse
     Inherits BusinessCommon
     ''' <summary>
-    ''' Passed to VSTLError in every Catch so wrapped exceptions name this class as their source.
+    ''' Passed to LANVOVEXError in every Catch so wrapped exceptions name this class as their source.
     ''' </summary>
     Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bChequesRecdClgHouse"
 
@@ -94,7 +94,7 @@ Public Class bChequesRecdClgHouse
                 FileWithFiller = IIf(IsDBNull(.Rows(0)("FileWithFiller")), 0, .Rows(0)("FileWithFiller"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -125,7 +125,7 @@ Public Class bChequesRecdClgHouse
                 .Rows(0)("FileWithFiller") = mvarFileWithFiller
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -144,7 +144,7 @@ Public Class bChequesRecdClgHouse
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -199,7 +199,7 @@ Public Class bChequesRecdClgHouse
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -229,7 +229,7 @@ Public Class bChequesRecdClgHouse
             crOLDAmount = Amount
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByCity_Tp_Dt", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByCity_Tp_Dt", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -253,7 +253,7 @@ Public Class bChequesRecdClgHouse
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidForOperations", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidForOperations", gModuleName)
         Finally
             rsTmp = Nothing
             rsBranches = Nothing
@@ -311,7 +311,7 @@ Public Class bChequesRecdClgHouse
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateChequesRecdEntries", gModuleName)
+            Throw LANVOVEXError(ex, "GenerateChequesRecdEntries", gModuleName)
         Finally
             dRef = Nothing
             rsCities = Nothing
@@ -324,7 +324,7 @@ Public Class bChequesRecdClgHouse
             dRef = Nothing
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForSendingToBranches", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForSendingToBranches", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -393,7 +393,7 @@ Public Class bChequesRecdClgHouse
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateGLEntryForSendToBranches", gModuleName)
+            Throw LANVOVEXError(ex, "GenerateGLEntryForSendToBranches", gModuleName)
         Finally
             dRef = Nothing
             rsCities = Nothing
@@ -407,7 +407,7 @@ Public Class bChequesRecdClgHouse
             dRef = Nothing
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkAsDespToBrn", gModuleName)
+            Throw LANVOVEXError(ex, "MarkAsDespToBrn", gModuleName)
         End Try
     End Function
 
@@ -425,7 +425,7 @@ Public Class bChequesRecdClgHouse
             crOLDAmount = Amount
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAlreadySendRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetAlreadySendRecord", gModuleName)
         End Try
     End Function
 
@@ -439,7 +439,7 @@ Public Class bChequesRecdClgHouse
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByDate_Type_FileName", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByDate_Type_FileName", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -574,7 +574,7 @@ Public Class bChequesRecdClgHouse
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateGLVchsWhenIwClgDispToBranches", gModuleName)
+            Throw LANVOVEXError(ex, "GenerateGLVchsWhenIwClgDispToBranches", gModuleName)
         Finally
             dRef = Nothing
             rsCities = Nothing
@@ -638,7 +638,7 @@ Public Class bChequesRecdClgHouse
             Next lgServiceBr
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "checkValidityForGLVchDuringDispatch", gModuleName)
+            Throw LANVOVEXError(ex, "checkValidityForGLVchDuringDispatch", gModuleName)
         Finally
             rsCities = Nothing
             rsBranches = Nothing

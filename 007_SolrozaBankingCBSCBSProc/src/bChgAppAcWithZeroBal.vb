@@ -118,7 +118,7 @@ Public Class bChgAppAcWithZeroBal
                     EntryNode = IIf(IsDBNull(.Item("EntryNode")), 0, .Item("EntryNode"))
                     EntryDate = GetDateForDB(.Item("EntryDate"))
                 Catch ex As Exception
-                    Throw VSTLError(ex, "FillProperties", gModuleName)
+                    Throw LANVOVEXError(ex, "FillProperties", gModuleName)
                 End Try
             End With
         End If
@@ -145,7 +145,7 @@ Public Class bChgAppAcWithZeroBal
                 .Item("EntryDate") = GetDateForDB(EntryDate)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     
@@ -166,7 +166,7 @@ Public Class bChgAppAcWithZeroBal
             FillProperties()
             Return True
         Catch ex As System.Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -194,7 +194,7 @@ Public Class bChgAppAcWithZeroBal
                 FillProperties()
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -205,7 +205,7 @@ Public Class bChgAppAcWithZeroBal
         Try
             GetList = objData.GetList
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 End Class

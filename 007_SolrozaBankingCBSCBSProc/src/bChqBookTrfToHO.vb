@@ -189,7 +189,7 @@ Public Class bChqBookTrfToHO
     ''' <summary>
     ''' Caller must ensure rsMain has a row; GetRecord calls this only when Rows.Count is non-zero.
     ''' Under Option Strict Off each value is converted implicitly, so a Pages value outside the
-    ''' Short range raises an overflow, rethrown through VSTLError.
+    ''' Short range raises an overflow, rethrown through LANVOVEXError.
     ''' </summary>
     Private Sub FillProperties()
         Const cFunctionName As String = "FillProperties"
@@ -217,7 +217,7 @@ Public Class bChqBookTrfToHO
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, cFunctionName, gModuleName)
+            Throw LANVOVEXError(ex, cFunctionName, gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -250,7 +250,7 @@ Public Class bChqBookTrfToHO
                 .Rows(0).Item("RecAuthorised") = IIf(RecAuthorised = 0, DBNull.Value, RecAuthorised)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, cFunctionName, gModuleName)
+            Throw LANVOVEXError(ex, cFunctionName, gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -271,7 +271,7 @@ Public Class bChqBookTrfToHO
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, cFunctionName, gModuleName)
+            Throw LANVOVEXError(ex, cFunctionName, gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -294,7 +294,7 @@ Public Class bChqBookTrfToHO
             Call FillRs()
             InsertUpdateRecord = objData.InsertUpdateRecord(rsMain)
         Catch ex As Exception
-            Throw VSTLError(ex, cFunctionName, gModuleName)
+            Throw LANVOVEXError(ex, cFunctionName, gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -311,7 +311,7 @@ Public Class bChqBookTrfToHO
             rsAvailableSeries = objData.GetAvailableSeriesForIssue((lgBranchId), intPages, pSeries, -1)
             Return rsAvailableSeries
         Catch ex As Exception
-            Throw VSTLError(ex, cFunctionName, gModuleName)
+            Throw LANVOVEXError(ex, cFunctionName, gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -343,7 +343,7 @@ Public Class bChqBookTrfToHO
                 PassReject = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, cFunctionName, gModuleName)
+            Throw LANVOVEXError(ex, cFunctionName, gModuleName)
         Finally
             obj = Nothing
         End Try
@@ -372,7 +372,7 @@ Public Class bChqBookTrfToHO
                 PassRejectHOReceive = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, cFunctionName, gModuleName)
+            Throw LANVOVEXError(ex, cFunctionName, gModuleName)
         Finally
             obj = Nothing
         End Try
@@ -389,7 +389,7 @@ Public Class bChqBookTrfToHO
             obj = New dChqBookTrfToHO
             GetListForHoChqReceive = obj.GetListForHoChqReceive
         Catch ex As Exception
-            Throw VSTLError(ex, cFunctionName, gModuleName)
+            Throw LANVOVEXError(ex, cFunctionName, gModuleName)
         Finally
             obj = Nothing
         End Try

@@ -7,7 +7,7 @@ Imports Solroza.Banking.CBS.Enums
 Public Class bChqDetails
     Inherits BusinessCommon
     ''' <summary>
-    ''' Passed to VSTLError so that wrapped exceptions name this class.
+    ''' Passed to LANVOVEXError so that wrapped exceptions name this class.
     ''' </summary>
     Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bChqDetails"
 
@@ -664,7 +664,7 @@ Public Class bChqDetails
                 OCCType = IIf(IsDBNull(.Rows(0)("OccType")), 0, .Rows(0)("OccType"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -741,7 +741,7 @@ Public Class bChqDetails
                 .Rows(0)("OccType") = IIf(OCCType = 0, DBNull.Value, OCCType)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -777,7 +777,7 @@ Public Class bChqDetails
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             lobjAccounts = Nothing
             objChqDetails = Nothing
@@ -819,7 +819,7 @@ Public Class bChqDetails
                 Call FillProperties()
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             objChqDetails = Nothing
         End Try
@@ -855,7 +855,7 @@ Public Class bChqDetails
                 PassReject = InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.DataUpdateEdit)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "PassReject", gModuleName)
+            Throw LANVOVEXError(ex, "PassReject", gModuleName)
         End Try
     End Function
 

@@ -77,7 +77,7 @@ Public Class bChqImage
                 FillImageFromRS(mvarBackSide, 2)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -93,7 +93,7 @@ Public Class bChqImage
                 FillRsWithImages(mvarBackSide, 2)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -110,7 +110,7 @@ Public Class bChqImage
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             DB = Nothing
         End Try
@@ -141,7 +141,7 @@ Public Class bChqImage
             ' layer left it.
             If InsertUpdateRecord Then Call FillProperties()
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             DB = Nothing
         End Try
@@ -176,7 +176,7 @@ Public Class bChqImage
                 myImage = Image.FromStream(ms)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "FillImageFromRS", gModuleName)
+            Throw LANVOVEXError(ex, "FillImageFromRS", gModuleName)
         End Try
     End Sub
 

@@ -163,7 +163,7 @@ Public Class bChqReturnFromRBI
                 Me.Status = IIf(IsDBNull(.Rows(0).Item("Status")), 0, .Rows(0).Item("Status"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -191,7 +191,7 @@ Public Class bChqReturnFromRBI
                 .Rows(0).Item("Status") = IIf(Me.Status = 0, DBNull.Value, Me.Status)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -208,7 +208,7 @@ Public Class bChqReturnFromRBI
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             DB = Nothing
         End Try
@@ -237,7 +237,7 @@ Public Class bChqReturnFromRBI
             ' layer left it.
             If InsertUpdateRecord Then Call FillProperties()
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             DB = Nothing
         End Try

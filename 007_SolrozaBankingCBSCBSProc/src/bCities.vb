@@ -555,12 +555,12 @@ Public Class bCities
             Dim objCities As New dCities
             ' CInt converts the text to a number, so "12.5" becomes 12 and "13.5" becomes 14 by
             ' banker's rounding. Text that is not numeric throws and is rethrown through
-            ' VSTLError.
+            ' LANVOVEXError.
             GetStateName = objCities.GetStateName(CInt(city))
         Catch ex As Exception
-            ' Errors are rethrown through VSTLError tagged with the method and module names. The
+            ' Errors are rethrown through LANVOVEXError tagged with the method and module names. The
             ' same pattern is used in every method here.
-            Throw VSTLError(ex, "GetStateName", g_modName)
+            Throw LANVOVEXError(ex, "GetStateName", g_modName)
         End Try
     End Function
     Public Function GetStateNameByCityName(ByVal cityName As String) As String
@@ -568,7 +568,7 @@ Public Class bCities
             Dim objCities As New dCities
             GetStateNameByCityName = objCities.GetStateNameByCityName(cityName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetStateNameByCityName", g_modName)
+            Throw LANVOVEXError(ex, "GetStateNameByCityName", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -727,7 +727,7 @@ Public Class bCities
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
     Public Function GetSearchList(ByRef StateID As Short, ByRef CityID As Short, ByRef CityName As String) As DataTable
@@ -737,7 +737,7 @@ Public Class bCities
             rsRecord = dbCities.GetSearchList(StateID, CityID, CityName)
             GetSearchList = rsRecord
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSearchList", g_modName)
+            Throw LANVOVEXError(ex, "GetSearchList", g_modName)
         End Try
     End Function
 
@@ -748,7 +748,7 @@ Public Class bCities
             rsRecord = dbCities.GetCityByState(StateID, Nothing)
             GetCityByState = rsRecord
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCityByState", g_modName)
+            Throw LANVOVEXError(ex, "GetCityByState", g_modName)
         End Try
     End Function
     Public Function GetCityGridList(ByRef CityID As Short) As DataTable
@@ -758,7 +758,7 @@ Public Class bCities
             rsRecord = dbCities.GetCityGridList(CityID)
             GetCityGridList = rsRecord
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCityGridList", g_modName)
+            Throw LANVOVEXError(ex, "GetCityGridList", g_modName)
         End Try
     End Function
 
@@ -814,7 +814,7 @@ Public Class bCities
             FillProperties()
             InsertUpdateRecord = Res
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
 
     End Function
@@ -825,7 +825,7 @@ Public Class bCities
             rs = objRec.GetList(intListOpt)
             GetList = rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -845,7 +845,7 @@ Public Class bCities
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckDuplicateCity", g_modName)
+            Throw LANVOVEXError(ex, "CheckDuplicateCity", g_modName)
         End Try
     End Function
     Public Function GetCityListValues(ByVal pCityCode As Int16) As DataTable
@@ -855,7 +855,7 @@ Public Class bCities
             rs = objRec.GetCityListValues(pCityCode)
             GetCityListValues = rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCityListValues", g_modName)
+            Throw LANVOVEXError(ex, "GetCityListValues", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -868,7 +868,7 @@ Public Class bCities
             rs = objRec.GetCityListByOptions(pFromCityCode, pToCityCode)
             GetCityListByOptions = rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCityListByOptions", g_modName)
+            Throw LANVOVEXError(ex, "GetCityListByOptions", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -1268,7 +1268,7 @@ Public Class bCities
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", g_modName)
+            Throw LANVOVEXError(ex, "RecordChanges", g_modName)
         End Try
     End Sub
 
@@ -1282,7 +1282,7 @@ Public Class bCities
             ' (2,147,483,647).
             GetCorrectionBatchID = CInt(objRunningNumbers.NextNumber(RunningNumbersEnum.BatchID))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCorrectionBatchId", g_modName)
+            Throw LANVOVEXError(ex, "GetCorrectionBatchId", g_modName)
         End Try
     End Function
 End Class

@@ -221,7 +221,7 @@ Public Class bClaimRequest
             r = Nothing
             Exit Sub
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "FillProperties", g_modName)
+            Throw basGen.LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -256,7 +256,7 @@ Public Class bClaimRequest
             r = Nothing
             Exit Sub
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "FillRs", g_modName)
+            Throw basGen.LANVOVEXError(ex, "FillRs", g_modName)
         End Try
 
     End Sub
@@ -280,7 +280,7 @@ Public Class bClaimRequest
             End If
             objData = Nothing
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetRecord", g_modName)
+            Throw basGen.LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -300,7 +300,7 @@ Public Class bClaimRequest
             End If
             objData = Nothing
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetRecord", g_modName)
+            Throw basGen.LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -339,14 +339,14 @@ Public Class bClaimRequest
             FillRs()
 
             ' Returns the data layer's status; failures from any step come back wrapped by
-            ' VSTLError.
+            ' LANVOVEXError.
             blnStatus = objData.InsertUpdateRecord(rsMain)
 
             objData = Nothing
 
             Return blnStatus
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw basGen.LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
 
     End Function
@@ -359,7 +359,7 @@ Public Class bClaimRequest
             ' Passes the date to the data layer and returns its table unchanged.
             getListOfClaimPayorderIssue = objData.getListOfClaimPayorderIssue(dtRecDate)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "getListOfClaimPayorderIssue", g_modName)
+            Throw basGen.LANVOVEXError(ex, "getListOfClaimPayorderIssue", g_modName)
         End Try
     End Function
 

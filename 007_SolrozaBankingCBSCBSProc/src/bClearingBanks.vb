@@ -8,7 +8,7 @@ Imports Solroza.Banking.CBS.Enums.EnumClass
 Public Class bClearingBanks
     Inherits BusinessCommon
     ''' <summary>
-    ''' Passed to every VSTLError call together with the method name so a rethrown error names its
+    ''' Passed to every LANVOVEXError call together with the method name so a rethrown error names its
     ''' source.
     ''' </summary>
     Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bClearingBanks"
@@ -196,7 +196,7 @@ Public Class bClearingBanks
                 mvarIsSelfBank = IIf(IsDBNull(.Rows(0).Item("IsSelfBank")), 0, .Rows(0).Item("IsSelfBank"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -229,13 +229,13 @@ Public Class bClearingBanks
                 .Rows(0).Item("IsSelfBank") = IIf(mvarIsSelfBank = 0, DBNull.Value, mvarIsSelfBank)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     Private Sub SaveAll()
         Try
         Catch ex As Exception
-            Throw VSTLError(ex, "SaveAll", gModuleName)
+            Throw LANVOVEXError(ex, "SaveAll", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -252,7 +252,7 @@ Public Class bClearingBanks
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             dp = Nothing
         End Try
@@ -298,7 +298,7 @@ Public Class bClearingBanks
             End If
             InsertUpdateRecord = r_bok
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             dp = Nothing
         End Try
@@ -309,7 +309,7 @@ Public Class bClearingBanks
             dp = New dClearingBanks
             GetList = dp.GetList(intListOpt, CityCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             dp = Nothing
         End Try
@@ -320,7 +320,7 @@ Public Class bClearingBanks
             oDP = New dClearingBanks
             Return oDP.GetAgentList(intCityCd)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAgentList", gModuleName)
+            Throw LANVOVEXError(ex, "GetAgentList", gModuleName)
         Finally
             oDP = Nothing
         End Try
@@ -334,7 +334,7 @@ Public Class bClearingBanks
             oDP = New dClearingBanks
             Return oDP.CheckDuplicate(intCityCode, ClgBankCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckDuplicate", gModuleName)
+            Throw LANVOVEXError(ex, "CheckDuplicate", gModuleName)
         Finally
             oDP = Nothing
         End Try
@@ -345,7 +345,7 @@ Public Class bClearingBanks
             oDP = New dClearingBanks
             Return oDP.GetBanksListByCityCode(intCityCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBanksListByCityCode", gModuleName)
+            Throw LANVOVEXError(ex, "GetBanksListByCityCode", gModuleName)
         Finally
             oDP = Nothing
         End Try
@@ -366,7 +366,7 @@ Public Class bClearingBanks
                 FillProperties()
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByCity_BankCode", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByCity_BankCode", gModuleName)
         Finally
             oDP = Nothing
         End Try
@@ -456,7 +456,7 @@ Public Class bClearingBanks
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
     End Sub
 End Class

@@ -113,7 +113,7 @@ Public Class bClearingBranches
 			Code = CInt(IIf(IsDBNull(rsTemp.Rows(0)("Code")), 0, rsTemp.Rows(0)("Code")))
 			Name = CStr(IIf(IsDBNull(rsTemp.Rows(0)("Name")), "", rsTemp.Rows(0)("Name")))
 			' CShort throws when the stored value is outside -32768 to 32767. The error is
-			' rethrown through VSTLError, and properties set above this line keep their new
+			' rethrown through LANVOVEXError, and properties set above this line keep their new
 			' values.
 			HighValue = CShort(IIf(IsDBNull(rsTemp.Rows(0)("HighValue")), 0, rsTemp.Rows(0)("HighValue")))
 			ClearingApplicable = CStr(IIf(IsDBNull(rsTemp.Rows(0)("ClearingApplicable")), "", rsTemp.Rows(0)("ClearingApplicable")))
@@ -121,7 +121,7 @@ Public Class bClearingBranches
 
 			rsTemp = Nothing
 		Catch ex As Exception
-			Throw VSTLError(ex, "FillProperties", gModuleName)
+			Throw LANVOVEXError(ex, "FillProperties", gModuleName)
 		End Try
 	End Sub
 
@@ -145,7 +145,7 @@ Public Class bClearingBranches
 
 			rsTemp = Nothing
 		Catch ex As Exception
-			Throw VSTLError(ex, "FillRs", gModuleName)
+			Throw LANVOVEXError(ex, "FillRs", gModuleName)
 		End Try
 	End Sub
 
@@ -159,7 +159,7 @@ Public Class bClearingBranches
 	Private Sub SaveAll()
 		Try
 		Catch myError As Exception
-			Throw VSTLError(myError, "SaveAll", gModuleName)
+			Throw LANVOVEXError(myError, "SaveAll", gModuleName)
 		End Try
 
 	End Sub
@@ -184,7 +184,7 @@ Public Class bClearingBranches
 			FillProperties()
 			GetRecord = True
 		Catch myError As Exception
-			Throw VSTLError(myError, "GetRecord", gModuleName)
+			Throw LANVOVEXError(myError, "GetRecord", gModuleName)
 		Finally
 			myDB = Nothing
 		End Try
@@ -239,7 +239,7 @@ Public Class bClearingBranches
 			myDB = Nothing
 			Exit Function
 		Catch myError As Exception
-			Throw VSTLError(myError, "InsertUpdateRecord", gModuleName)
+			Throw LANVOVEXError(myError, "InsertUpdateRecord", gModuleName)
 		End Try
 
 	End Function
@@ -254,7 +254,7 @@ Public Class bClearingBranches
 			myDB = New dClearingBranches
 			GetList = myDB.GetList(intListOpt, CityCode)
 		Catch myError As Exception
-			Throw VSTLError(myError, "GetList", gModuleName)
+			Throw LANVOVEXError(myError, "GetList", gModuleName)
 		End Try
 	End Function
 
@@ -270,7 +270,7 @@ Public Class bClearingBranches
 			CheckDuplicate = myDB.CheckDuplicate(intCityCode, ClgBankCode, ClgBranchCode)
 			Exit Function
 		Catch myError As Exception
-			Throw VSTLError(myError, "CheckDuplicate", gModuleName)
+			Throw LANVOVEXError(myError, "CheckDuplicate", gModuleName)
 		Finally
 			myDB = Nothing
 		End Try
@@ -289,7 +289,7 @@ Public Class bClearingBranches
 			End If
 
 		Catch myError As Exception
-			Throw VSTLError(myError, "GetListByCity_BrCode", gModuleName)
+			Throw LANVOVEXError(myError, "GetListByCity_BrCode", gModuleName)
 		Finally
 			myDB = Nothing
 		End Try
@@ -307,7 +307,7 @@ Public Class bClearingBranches
 				FillProperties()
 			End If
 		Catch myError As Exception
-			Throw VSTLError(myError, "GetRecordByCity_Bank_BrCode", gModuleName)
+			Throw LANVOVEXError(myError, "GetRecordByCity_Bank_BrCode", gModuleName)
 		Finally
 			myDB = Nothing
 		End Try
@@ -319,7 +319,7 @@ Public Class bClearingBranches
 			myDB = New dClearingBranches
 			oDt = myDB.GetListByCity_BankCode(intCityCode, intBkCode)
 		Catch myError As Exception
-			Throw VSTLError(myError, "GetListByCity_BankCode", gModuleName)
+			Throw LANVOVEXError(myError, "GetListByCity_BankCode", gModuleName)
 		Finally
 			myDB = Nothing
 		End Try
@@ -371,7 +371,7 @@ Public Class bClearingBranches
 
 			rsTemp = Nothing
 		Catch myError As Exception
-			Throw VSTLError(myError, "RecordChanges", gModuleName)
+			Throw LANVOVEXError(myError, "RecordChanges", gModuleName)
 		End Try
 	End Sub
 End Class

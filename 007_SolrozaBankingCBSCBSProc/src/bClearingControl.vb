@@ -156,7 +156,7 @@ Public Class bClearingControl
             rsTemp = Nothing
 
         Catch myError As Exception
-            Throw VSTLError(myError, "FillProperties", gModuleName)
+            Throw LANVOVEXError(myError, "FillProperties", gModuleName)
         End Try
 
 
@@ -188,7 +188,7 @@ Public Class bClearingControl
             rsTemp = Nothing
 
         Catch myError As Exception
-            Throw VSTLError(myError, "FillRs", gModuleName)
+            Throw LANVOVEXError(myError, "FillRs", gModuleName)
         End Try
 
 
@@ -203,7 +203,7 @@ Public Class bClearingControl
 
 
         Catch myError As Exception
-            Throw VSTLError(myError, "SaveAll", gModuleName)
+            Throw LANVOVEXError(myError, "SaveAll", gModuleName)
         End Try
     End Sub
 
@@ -231,7 +231,7 @@ Public Class bClearingControl
 
             GetRecord = True
         Catch myError As Exception
-            Throw VSTLError(myError, "GetRecord", gModuleName)
+            Throw LANVOVEXError(myError, "GetRecord", gModuleName)
         Finally
             myDB = Nothing
         End Try
@@ -277,7 +277,7 @@ Public Class bClearingControl
             myDB = Nothing
             Exit Function
         Catch myError As Exception
-            Throw VSTLError(myError, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(myError, "InsertUpdateRecord", gModuleName)
         Finally
             myDB = Nothing
         End Try

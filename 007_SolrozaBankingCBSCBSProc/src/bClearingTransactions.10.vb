@@ -79,7 +79,7 @@ Partial Public Class bClearingTransactions
                 GetListForSpecifiedCritierias = dt
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForSpecifiedCritierias", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForSpecifiedCritierias", gModuleName)
         Finally
             objClearingTrans = Nothing
         End Try
@@ -110,7 +110,7 @@ Partial Public Class bClearingTransactions
                                                                             crAmount,
                                                                             crAmount)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetReturnCharges", gModuleName)
+            Throw LANVOVEXError(ex, "GetReturnCharges", gModuleName)
         Finally
             objChgCalc = Nothing
         End Try
@@ -126,7 +126,7 @@ Partial Public Class bClearingTransactions
             Dim dt As DataTable = objClg.GetClearingStatusListCityWise(vrClgDate, intClgTp, intCityCode)
             GetClearingStatusListCityWise = dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetClearingStatusListCityWise", gModuleName)
+            Throw LANVOVEXError(ex, "GetClearingStatusListCityWise", gModuleName)
         Finally
             objClg = Nothing
         End Try
@@ -142,7 +142,7 @@ Partial Public Class bClearingTransactions
             Dim dt As DataTable = objClg.GetClearingStatusListBrWise(vrClgDate, intClgTp, intCityCode)
             GetClearingStatusListBrWise = dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetClearingStatusListBrWise", gModuleName)
+            Throw LANVOVEXError(ex, "GetClearingStatusListBrWise", gModuleName)
         Finally
             objClg = Nothing
         End Try
@@ -167,7 +167,7 @@ Partial Public Class bClearingTransactions
                                                                                lgEndRecNo)
             GetListToChangeClearingType = dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToChangeClearingType", gModuleName)
+            Throw LANVOVEXError(ex, "GetListToChangeClearingType", gModuleName)
         Finally
             objClearingTrans = Nothing
         End Try
@@ -226,7 +226,7 @@ Partial Public Class bClearingTransactions
                 .InsertUpdateRecord(DataUpdateEnum.gInsert)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkNarrationRemarks", gModuleName)
+            Throw LANVOVEXError(ex, "MarkNarrationRemarks", gModuleName)
         Finally
             objTrnMemo = Nothing
         End Try
@@ -277,7 +277,7 @@ Partial Public Class bClearingTransactions
                 End With
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateTrnLoanDetails", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateTrnLoanDetails", gModuleName)
         Finally
             objTrnLoanDetails = Nothing
         End Try
@@ -302,7 +302,7 @@ Partial Public Class bClearingTransactions
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteLoanDetails", gModuleName)
+            Throw LANVOVEXError(ex, "DeleteLoanDetails", gModuleName)
         Finally
             objLoanDetails = Nothing
         End Try
@@ -316,7 +316,7 @@ Partial Public Class bClearingTransactions
         Try
             SaveAll = True
         Catch ex As Exception
-            Throw VSTLError(ex, "SaveAll", gModuleName)
+            Throw LANVOVEXError(ex, "SaveAll", gModuleName)
         End Try
     End Function
 #End Region
@@ -337,7 +337,7 @@ Partial Public Class bClearingTransactions
             If intClgType = 6 Then strClgTypeDescr = "Return"
             Return strClgTypeDescr
         Catch ex As Exception
-            Throw VSTLError(ex, "GetClearingTypeDescr", gModuleName)
+            Throw LANVOVEXError(ex, "GetClearingTypeDescr", gModuleName)
         End Try
     End Function
 #End Region
@@ -357,7 +357,7 @@ Partial Public Class bClearingTransactions
             pTrnAcBrId = getBranchCityId(Val(Mid(pAcNo, 1, 4)))
             If lBranchCityId <> pTrnAcBrId Then IsTrnOfOtherCity = True
         Catch ex As Exception
-            Throw VSTLError(ex, "IsTrnOfOtherCity", gModuleName)
+            Throw LANVOVEXError(ex, "IsTrnOfOtherCity", gModuleName)
         End Try
     End Function
 #End Region
@@ -389,7 +389,7 @@ Partial Public Class bClearingTransactions
             IsFirstTrnEntryofTheAc = objdDlyTrns.IsFirstTrnEntryofTheAc(dblAcNo)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsFirstTrnEntryofTheAc", gModuleName)
+            Throw LANVOVEXError(ex, "IsFirstTrnEntryofTheAc", gModuleName)
         Finally
             objdDlyTrns = Nothing
         End Try
@@ -428,7 +428,7 @@ Partial Public Class bClearingTransactions
                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0373")
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "isTrnValidForFirstEntry", gModuleName)
+            Throw LANVOVEXError(ex, "isTrnValidForFirstEntry", gModuleName)
         Finally
             objAcType = Nothing
         End Try
@@ -450,7 +450,7 @@ Partial Public Class bClearingTransactions
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "isTrnValidDuringNewAcPeriod", gModuleName)
+            Throw LANVOVEXError(ex, "isTrnValidDuringNewAcPeriod", gModuleName)
         Finally
             objAcType = Nothing
         End Try
@@ -480,7 +480,7 @@ Partial Public Class bClearingTransactions
                 End With
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "isNewAcPeriod", gModuleName)
+            Throw LANVOVEXError(ex, "isNewAcPeriod", gModuleName)
         Finally
             objAcMast = Nothing
         End Try
@@ -503,7 +503,7 @@ Partial Public Class bClearingTransactions
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "getSelfBankCode", gModuleName)
+            Throw LANVOVEXError(ex, "getSelfBankCode", gModuleName)
         Finally
             dt = Nothing
             objCities = Nothing
@@ -538,7 +538,7 @@ Partial Public Class bClearingTransactions
             objTrnLoanDetails = Nothing
             objLoanDetails = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "LoanReturnEffects", gModuleName)
+            Throw LANVOVEXError(ex, "LoanReturnEffects", gModuleName)
         End Try
     End Function
 #End Region
@@ -555,7 +555,7 @@ Partial Public Class bClearingTransactions
 
             ReverseRDInstlEffects = objDepmast.MarkRDInstallmentReversal(Acno, DepositNumber, ValueDate, Amount, ReturnCharges)
         Catch ex As Exception
-            Throw VSTLError(ex, "ReverseRDInstlEffects", gModuleName)
+            Throw LANVOVEXError(ex, "ReverseRDInstlEffects", gModuleName)
         Finally
             objDepmast = Nothing
         End Try
@@ -712,7 +712,7 @@ Partial Public Class bClearingTransactions
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "setLoanRecValues", gModuleName)
+            Throw LANVOVEXError(ex, "setLoanRecValues", gModuleName)
         Finally
             objAct = Nothing
             objLoanDet = Nothing
@@ -737,7 +737,7 @@ Partial Public Class bClearingTransactions
                 MarkUsedAmountInDisbSchd = objDisb.ReverseUsedAmtInSchd(Acno, TrnDate, Amount)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkUsedAmountInDisbSchd", gModuleName)
+            Throw LANVOVEXError(ex, "MarkUsedAmountInDisbSchd", gModuleName)
         Finally
             objDisb = Nothing
         End Try
@@ -772,7 +772,7 @@ Partial Public Class bClearingTransactions
                                                              pChequeNumber)
             GetListForTrnCorrection_Deletion = dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForTrnCorrection_Deletion", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForTrnCorrection_Deletion", gModuleName)
         Finally
             objClgCorr = Nothing
         End Try

@@ -69,7 +69,7 @@ Partial Public Class bClearingTransactions
                    End If
                End If
            Catch ex As Exception
-               Throw VSTLError(ex, "setMyTrnOption", gModuleName)
+               Throw LANVOVEXError(ex, "setMyTrnOption", gModuleName)
            Finally
                objBankParam = Nothing
            End Try
@@ -110,7 +110,7 @@ Partial Public Class bClearingTransactions
                    MarkForDeletion = objClgTran.InsertUpdateRecord(rsMain)
                End If
            Catch ex As Exception
-               Throw VSTLError(ex, "MarkForDeletion", gModuleName)
+               Throw LANVOVEXError(ex, "MarkForDeletion", gModuleName)
            Finally
                objClgTran = Nothing
            End Try
@@ -145,7 +145,7 @@ Partial Public Class bClearingTransactions
                End If
 
            Catch ex As Exception
-               Throw VSTLError(ex, "isValidForDeleteMarking", gModuleName)
+               Throw LANVOVEXError(ex, "isValidForDeleteMarking", gModuleName)
            Finally
                objUser = Nothing
            End Try
@@ -233,7 +233,7 @@ Partial Public Class bClearingTransactions
                    TrnProcessType = .TrnProcessType
                End With
            Catch ex As Exception
-               Throw VSTLError(ex, "setValuesToOwnObject", gModuleName)
+               Throw LANVOVEXError(ex, "setValuesToOwnObject", gModuleName)
            End Try
 
        End Function
@@ -244,7 +244,7 @@ Partial Public Class bClearingTransactions
                objClg = New dClearingTransactions
                Return objClg.GetListForUnlockBankBranch(lngBranchcode, intForPostingCredit)
            Catch ex As Exception
-               Throw VSTLError(ex, "GetListForUnlockBankBranch", gModuleName)
+               Throw LANVOVEXError(ex, "GetListForUnlockBankBranch", gModuleName)
            Finally
                objClg = Nothing
            End Try
@@ -522,7 +522,7 @@ Partial Public Class bClearingTransactions
 ErrExit:
 
            Catch ex As Exception
-               Throw VSTLError(ex, "PostClearing", gModuleName)
+               Throw LANVOVEXError(ex, "PostClearing", gModuleName)
            Finally
                objDlyPost = Nothing
                ' The return value is always InsertUpdate, which overrides the PostClearing =

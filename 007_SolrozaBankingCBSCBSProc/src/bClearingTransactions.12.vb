@@ -331,7 +331,7 @@ Partial Public Class bClearingTransactions
         Catch ex As Exception
             ' Any exception is wrapped with the method and module name and rethrown, so
             ' ReleaseClearing returns False only on the checked failures.
-            Throw VSTLError(ex, "ReleaseClearing", gModuleName)
+            Throw LANVOVEXError(ex, "ReleaseClearing", gModuleName)
         Finally
             ObjTrnClgDetails = Nothing
             ObjAccounts = Nothing
@@ -379,7 +379,7 @@ Partial Public Class bClearingTransactions
 
             Return wAcExchAmt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTransAmtConverToAcCurrency", gModuleName)
+            Throw LANVOVEXError(ex, "GetTransAmtConverToAcCurrency", gModuleName)
         Finally
             objCurrency = Nothing
         End Try
@@ -397,7 +397,7 @@ Partial Public Class bClearingTransactions
             objClearing = New dClearingTransactions
             Return objClearing.BuildRecordSetForSlips(pBranchList, vrBkDateClgTpLst, vrClgHsLst, vrClgType, vrBkApprStr, vrBrApprStr, strLots, pCityCode, SelType)
         Catch ex As Exception
-            Throw VSTLError(ex, "BuildRecordSetForSlips", gModuleName)
+            Throw LANVOVEXError(ex, "BuildRecordSetForSlips", gModuleName)
         Finally
             objClearing = Nothing
         End Try
@@ -412,7 +412,7 @@ Partial Public Class bClearingTransactions
             Return pclrbkslips.InsertUpdateSlipBooking(dt, pAuto, pBatchAuto)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateSlipBooking", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateSlipBooking", gModuleName)
         Finally
         End Try
     End Function
@@ -426,7 +426,7 @@ Partial Public Class bClearingTransactions
             Dim pClrBkSlip As New dClearingTransactions
             retDttable = pClrBkSlip.GetSlipBookingRecords(BatchAuto, BranchCode, isAutho)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSlipBookingRecords", gModuleName)
+            Throw LANVOVEXError(ex, "GetSlipBookingRecords", gModuleName)
         Finally
         End Try
         Return retDttable
@@ -438,7 +438,7 @@ Partial Public Class bClearingTransactions
             Dim pClrBkSlip As New dClearingTransactions
             retDttable = pClrBkSlip.GetNotPostedSlipBookingBatch(BranchCode, TrnDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNotPostedSlipBookingBatch", gModuleName)
+            Throw LANVOVEXError(ex, "GetNotPostedSlipBookingBatch", gModuleName)
         Finally
         End Try
         Return retDttable
@@ -450,7 +450,7 @@ Partial Public Class bClearingTransactions
             Dim pClrBkSlip As New dClearingTransactions
             retBln = pClrBkSlip.UpdateSlipBookingAmount(BatchAuto, Amount)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSlipBookingRecords", gModuleName)
+            Throw LANVOVEXError(ex, "GetSlipBookingRecords", gModuleName)
         Finally
         End Try
         Return retBln
@@ -461,7 +461,7 @@ Partial Public Class bClearingTransactions
             Dim pClrBkSlip As New dClearingTransactions
             retBln = pClrBkSlip.UpdateSlipBookingTotalCheque(BatchAuto, totCheque)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateSlipBookingTotalCheque", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateSlipBookingTotalCheque", gModuleName)
         Finally
         End Try
         Return retBln
@@ -477,7 +477,7 @@ Partial Public Class bClearingTransactions
             Dim pClrBkSlip As New dClearingTransactions
             retBln = pClrBkSlip.UpdateDailyAutoForSlipBooking(ClgAuto, mClgTrnDate, mDailyAuto, mDailyTrnDate, mbranchcode)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateDailyAutoForSlipBooking", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateDailyAutoForSlipBooking", gModuleName)
         Finally
         End Try
         Return retBln
@@ -490,7 +490,7 @@ Partial Public Class bClearingTransactions
             objClrTrn = New dClearingTransactions
             retdttab = objClrTrn.GetBookingClgSummary(pBranchCode, pTrnDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBookingClgSummary", gModuleName)
+            Throw LANVOVEXError(ex, "GetBookingClgSummary", gModuleName)
         Finally
             objClrTrn = Nothing
         End Try
@@ -506,7 +506,7 @@ Partial Public Class bClearingTransactions
             retBln = pClrBkSlip.DeleteSlipBookingBatch(pBatchAuto)
             pClrBkSlip = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteSlipBookingBatch", gModuleName)
+            Throw LANVOVEXError(ex, "DeleteSlipBookingBatch", gModuleName)
         End Try
         Return retBln
     End Function
@@ -517,7 +517,7 @@ Partial Public Class bClearingTransactions
             Dim pClrBkSlip As New dClearingTransactions
             retDttable = pClrBkSlip.GetSlipBookingRecordsForClgAuto(ClgAuto, BranchCode, TrnDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSlipBookingRecordsForClgAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetSlipBookingRecordsForClgAuto", gModuleName)
         Finally
         End Try
         Return retDttable

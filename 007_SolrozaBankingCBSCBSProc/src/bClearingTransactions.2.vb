@@ -142,7 +142,7 @@ Partial Public Class bClearingTransactions : Inherits BusinessCommon
             ' Any failure is wrapped with this method's name and rethrown. Values assigned before
             ' the failing column keep their new contents, so the object can be left part old
             ' record, part new.
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 

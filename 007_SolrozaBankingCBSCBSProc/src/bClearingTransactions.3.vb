@@ -101,7 +101,7 @@ Partial Public Class bClearingTransactions : Inherits BusinessCommon
                 .Rows(0).Item("FDBookingAuto") = mvarFDBookingAuto
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 #End Region
@@ -151,7 +151,7 @@ Partial Public Class bClearingTransactions : Inherits BusinessCommon
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             rsClg = Nothing
         End Try
@@ -297,7 +297,7 @@ Partial Public Class bClearingTransactions : Inherits BusinessCommon
             InsertUpdateRecord = True
         Catch ex As Exception
 
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             rsClg = Nothing
             rsRun = Nothing

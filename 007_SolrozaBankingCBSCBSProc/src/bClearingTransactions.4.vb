@@ -79,7 +79,7 @@ InvalidStatus:
             IsValid = tmpOK
 
         Catch ex As System.Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         End Try
 
     End Function
@@ -424,7 +424,7 @@ InvalidStatus:
             Return assigned
 
         Catch ex As System.Exception
-            Throw VSTLError(ex, "isValidGeneral", gModuleName)
+            Throw LANVOVEXError(ex, "isValidGeneral", gModuleName)
         Finally
 
             branchObject = Nothing
@@ -466,7 +466,7 @@ InvalidStatus:
             IsValidMultipleCredit = assigned
 
         Catch ex As System.Exception
-            Throw VSTLError(ex, "IsValidMultipleCredit", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidMultipleCredit", gModuleName)
         End Try
 
 

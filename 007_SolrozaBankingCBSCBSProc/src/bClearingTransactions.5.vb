@@ -381,7 +381,7 @@ Partial Public Class bClearingTransactions
             End With 'objAccounts
         Catch ex As Exception
             ' Every failure is rethrown wrapped with the method and module names.
-            Throw VSTLError(ex, "IsValidAccount", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidAccount", gModuleName)
         Finally
             objAccounts = Nothing
             objTerminals = Nothing
@@ -433,7 +433,7 @@ Partial Public Class bClearingTransactions
         Catch ex As Exception
             ' Exceptions are rethrown wrapped. A failure after some inserts leaves those
             ' earlier calls already made.
-            Throw VSTLError(ex, "AddMultipleCrTrns", gModuleName)
+            Throw LANVOVEXError(ex, "AddMultipleCrTrns", gModuleName)
         Finally
             objTrnClgMultipleCr = Nothing
         End Try
@@ -457,7 +457,7 @@ Partial Public Class bClearingTransactions
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Lock_UnLockBankBranch", gModuleName)
+            Throw LANVOVEXError(ex, "Lock_UnLockBankBranch", gModuleName)
         Finally
             objdClearingTransactions = Nothing
         End Try
@@ -480,7 +480,7 @@ Partial Public Class bClearingTransactions
             Return objdClearingTransactions.GetNormalClearingList(BranchID, EnForPosting_Cr, pClgType, blnIsClgThroughServiceBranch)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNormalClearingList", gModuleName)
+            Throw LANVOVEXError(ex, "GetNormalClearingList", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -524,7 +524,7 @@ Partial Public Class bClearingTransactions
 
             GetUnAuthorisedListForDayEnd = strList
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedListForDayEnd", gModuleName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedListForDayEnd", gModuleName)
         Finally
             dtblMain = Nothing
             objdClearingTransactions = Nothing
@@ -538,7 +538,7 @@ Partial Public Class bClearingTransactions
             objdClearingTransactions = New dClearingTransactions
             Return objdClearingTransactions.GetLockTransactionsList(BranchID, EnForPosting_Cr, False)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLockTransactionsList", gModuleName)
+            Throw LANVOVEXError(ex, "GetLockTransactionsList", gModuleName)
         Finally
             objdClearingTransactions = Nothing
         End Try

@@ -141,7 +141,7 @@ Partial Public Class bClearingTransactions
             blnSamePassingUsr = False
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PassTrn", gModuleName)
+            Throw LANVOVEXError(ex, "PassTrn", gModuleName)
         Finally
             objAcmast = Nothing
         End Try
@@ -184,7 +184,7 @@ Partial Public Class bClearingTransactions
             RejectTrn = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RejectTrn", gModuleName)
+            Throw LANVOVEXError(ex, "RejectTrn", gModuleName)
         End Try
     End Function
 
@@ -297,7 +297,7 @@ Partial Public Class bClearingTransactions
             Generate_GL_Voucher = blnIsSucceed
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Generate_GL_Voucher", gModuleName)
+            Throw LANVOVEXError(ex, "Generate_GL_Voucher", gModuleName)
         Finally
             objBnkPara = Nothing
             objCity = Nothing
@@ -328,7 +328,7 @@ Partial Public Class bClearingTransactions
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetIndividualListForPosting_Cr", gModuleName)
+            Throw LANVOVEXError(ex, "GetIndividualListForPosting_Cr", gModuleName)
         End Try
     End Function
 
@@ -358,7 +358,7 @@ Partial Public Class bClearingTransactions
             Return Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForPosting_Cr", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForPosting_Cr", gModuleName)
         Finally
             objClgTran = Nothing
         End Try
@@ -498,7 +498,7 @@ Partial Public Class bClearingTransactions
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertMultiple_Cr_In_Daily", gModuleName)
+            Throw LANVOVEXError(ex, "InsertMultiple_Cr_In_Daily", gModuleName)
         End Try
 
     End Function

@@ -86,7 +86,7 @@ Partial Public Class bClearingTransactions
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Post_ReleaseIndividualClearing", gModuleName)
+            Throw LANVOVEXError(ex, "Post_ReleaseIndividualClearing", gModuleName)
         End Try
 
     End Function
@@ -152,13 +152,13 @@ Partial Public Class bClearingTransactions
             Next
             GetTransactionListForQry = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTransactionListForQry", gModuleName)
+            Throw LANVOVEXError(ex, "GetTransactionListForQry", gModuleName)
         End Try
     End Function
 
     ''' <summary>
     ''' This wrapper and the three below pass straight through to dClearingTransactions and wrap any
-    ''' error with VSTLError.
+    ''' error with LANVOVEXError.
     ''' </summary>
     Public Function GetListToMarkReturn(ByVal iBranchId As Integer, ByVal vrClgDate As Object, ByVal iClgTp As Short, ByVal lgClgBank As Integer, ByVal pChequeNo As Integer) As DataTable
         Dim obj As dClearingTransactions
@@ -166,7 +166,7 @@ Partial Public Class bClearingTransactions
             obj = New dClearingTransactions
             GetListToMarkReturn = obj.GetListToMarkReturn(iBranchId, vrClgDate, iClgTp, lgClgBank, pChequeNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToMarkReturn", gModuleName)
+            Throw LANVOVEXError(ex, "GetListToMarkReturn", gModuleName)
         Finally
             obj = Nothing
         End Try
@@ -178,7 +178,7 @@ Partial Public Class bClearingTransactions
             obj = New dClearingTransactions
             GetListToMarkReturnCTS = obj.GetListToMarkReturnCTS(iBranchId, vrClgDate, iClgTp, lgClgBank, pChequeNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToMarkReturnCTS", gModuleName)
+            Throw LANVOVEXError(ex, "GetListToMarkReturnCTS", gModuleName)
         Finally
             obj = Nothing
         End Try
@@ -190,7 +190,7 @@ Partial Public Class bClearingTransactions
             obj = New dClearingTransactions
             GetListToMarkReturnGroupCTS = obj.GetListToMarkReturnGroupCTS(iBranchId)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToMarkReturnGroupCTS", gModuleName)
+            Throw LANVOVEXError(ex, "GetListToMarkReturnGroupCTS", gModuleName)
         Finally
             obj = Nothing
         End Try
@@ -202,7 +202,7 @@ Partial Public Class bClearingTransactions
             obj = New dClearingTransactions
             GetListToMarkReturnGroup = obj.GetListToMarkReturnGroup(iBranchId)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToMarkReturnGroup", gModuleName)
+            Throw LANVOVEXError(ex, "GetListToMarkReturnGroup", gModuleName)
         Finally
             obj = Nothing
         End Try
@@ -424,7 +424,7 @@ Partial Public Class bClearingTransactions
 
             PostReturnMarking = flgRetVal
         Catch ex As Exception
-            Throw VSTLError(ex, "PostReturnMarking", gModuleName)
+            Throw LANVOVEXError(ex, "PostReturnMarking", gModuleName)
 
         Finally
             objRunNum = Nothing
@@ -522,7 +522,7 @@ Partial Public Class bClearingTransactions
                 End With
             Next
         Catch ex As Exception
-            Throw VSTLError(ex, "DailyInsForPartyDrClgAmt_Return", gModuleName)
+            Throw LANVOVEXError(ex, "DailyInsForPartyDrClgAmt_Return", gModuleName)
 
         Finally
             objDailyTransactions = Nothing

@@ -100,7 +100,7 @@ Partial Public Class bClearingTransactions
                 End With
             Next
         Catch ex As Exception
-            Throw VSTLError(ex, "DailyInsForPartyDrChgAmt_Return", gModuleName)
+            Throw LANVOVEXError(ex, "DailyInsForPartyDrChgAmt_Return", gModuleName)
         Finally
             objDalyTrn = Nothing
         End Try
@@ -179,7 +179,7 @@ Partial Public Class bClearingTransactions
                 RaiseEvent PostCreditEvent(strEventMsg)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "DailyInsForGLCrTotalClgAmt_Return", gModuleName)
+            Throw LANVOVEXError(ex, "DailyInsForGLCrTotalClgAmt_Return", gModuleName)
         Finally
             objDalyTrn = Nothing
             objAcc = Nothing
@@ -190,7 +190,7 @@ Partial Public Class bClearingTransactions
 
     ''' <summary>
     ''' This method has no Try block, so exceptions from the insert reach the caller without
-    ''' VSTLError wrapping.
+    ''' LANVOVEXError wrapping.
     ''' </summary>
     Function DailyInsForPLCrTotalChgAmt_Return(ByVal crTotalRtnChgAmt As Object, ByVal vPLChargesAc As Double) As Boolean
         '----During Return of Clg cheques, the Charges Amt is to be inserted from PL
@@ -237,7 +237,7 @@ ExitPart:
             GetAlreadyReturnMarkedList = objDBClg.GetAlreadyReturnMarkedList(iBranchId, vrClgDate, iClgTp, lgClgBank, lgClgBranch)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAlreadyReturnMarkedList", gModuleName)
+            Throw LANVOVEXError(ex, "GetAlreadyReturnMarkedList", gModuleName)
         End Try
     End Function
 
@@ -267,7 +267,7 @@ ExitPart:
             End With
 ErrPart:
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateForMultipleCheques", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateForMultipleCheques", gModuleName)
         Finally
             ' The collection is cleared on every exit, including errors, so it has to be loaded
             ' again before the next call.
@@ -316,7 +316,7 @@ ErrPart:
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateForMultipleCheques", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateForMultipleCheques", gModuleName)
         Finally
             ObjMultipleChq = Nothing
         End Try
@@ -384,7 +384,7 @@ ErrPart:
             ' entries failed, and also for an empty list. Failures show only in the raised events.
             OptVal = True
         Catch ex As Exception
-            Throw VSTLError(ex, "PassTrnGlobally", gModuleName)
+            Throw LANVOVEXError(ex, "PassTrnGlobally", gModuleName)
         End Try
         PassTrnGlobally = OptVal
     End Function
@@ -401,7 +401,7 @@ ErrPart:
                 GetListForSchdSlip = dbClgTrn.GetListForSchdSlip(pBranchList, OnlyAuthoRcds, pCityCode, True, homeClearing)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForSchdSlip", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForSchdSlip", gModuleName)
         Finally
             dbClgTrn = Nothing
         End Try
@@ -413,7 +413,7 @@ ErrPart:
             dbClgTrn = New dClearingTransactions
             GetBank_BranchListForSlipSchd = dbClgTrn.GetBank_BranchListForSlipSchd(pBranchList, vrBkDateClgTpLst, vrClgHsLst, strLots, pCityCode, showClrBankList)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBank_BranchListForSlipSchd", gModuleName)
+            Throw LANVOVEXError(ex, "GetBank_BranchListForSlipSchd", gModuleName)
         Finally
             dbClgTrn = Nothing
         End Try
@@ -424,7 +424,7 @@ ErrPart:
             dbClgTrn = New dClearingTransactions
             BuildSqlStringForSchd = dbClgTrn.BuildSqlStringForSchd(pBranchList, vrBkDateClgTpLst, vrClgHsLst, vrClgType, blnInclBanksWith0Chqs, vrBkApprStr, vrBrApprStr, pCityCode, strLots, blnBranchWiseSummary, showClrBankList, homeClearing)
         Catch ex As Exception
-            Throw VSTLError(ex, "BuildSqlStringForSchd", gModuleName)
+            Throw LANVOVEXError(ex, "BuildSqlStringForSchd", gModuleName)
         Finally
             dbClgTrn = Nothing
         End Try
@@ -437,7 +437,7 @@ ErrPart:
             GetListToPrepareLots = dbClgTrn.GetListToPrepareLots(lgBranchId, intClgTp, lgEndAuto, blnIsClearingThroughServiceBranch)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToPrepareLots", gModuleName)
+            Throw LANVOVEXError(ex, "GetListToPrepareLots", gModuleName)
         Finally
             dbClgTrn = Nothing
         End Try

@@ -150,7 +150,7 @@ Partial Public Class bClearingTransactions
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateLotEntry", gModuleName)
+            Throw LANVOVEXError(ex, "GenerateLotEntry", gModuleName)
         Finally
             dClearingTr = Nothing
             cLotData = Nothing
@@ -185,7 +185,7 @@ Partial Public Class bClearingTransactions
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLotSize", gModuleName)
+            Throw LANVOVEXError(ex, "GetLotSize", gModuleName)
         Finally
             dCities = Nothing
         End Try
@@ -196,7 +196,7 @@ Partial Public Class bClearingTransactions
         Try
             CreateView_RtnRcdSet = dClearing.CreateView_RtnRcdSet(strViewName, strCrVwQry)
         Catch ex As Exception
-            Throw VSTLError(ex, "CreateView_RtnRcdSet", gModuleName)
+            Throw LANVOVEXError(ex, "CreateView_RtnRcdSet", gModuleName)
         End Try
     End Function
 
@@ -263,7 +263,7 @@ Partial Public Class bClearingTransactions
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ProceedForPosting_Cr", gModuleName)
+            Throw LANVOVEXError(ex, "ProceedForPosting_Cr", gModuleName)
         Finally
             dCities = Nothing
             dBranchMaster = Nothing
@@ -283,7 +283,7 @@ Partial Public Class bClearingTransactions
             dsResult = dClearing.GetBranchWiseTotalListForPost_Cr(iCityCode, intPst_Cr, intClgTp, vrClgDate, BranchCode)
             Return dsResult
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBranchWiseTotalListForPost_Cr", gModuleName)
+            Throw LANVOVEXError(ex, "GetBranchWiseTotalListForPost_Cr", gModuleName)
         Finally
             dClearing = Nothing
         End Try
@@ -324,7 +324,7 @@ Partial Public Class bClearingTransactions
                 ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0369") & "|"
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "PostClearingThruServiceBrGlobally", gModuleName)
+            Throw LANVOVEXError(ex, "PostClearingThruServiceBrGlobally", gModuleName)
         End Try
 
     End Function
@@ -362,7 +362,7 @@ Partial Public Class bClearingTransactions
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ReleaseClearingThruServiceBrGlobally", gModuleName)
+            Throw LANVOVEXError(ex, "ReleaseClearingThruServiceBrGlobally", gModuleName)
         End Try
 
     End Function
@@ -376,7 +376,7 @@ Partial Public Class bClearingTransactions
             dsResult = dClearing.GetLockTransactionsList(iCityCode, EnForPosting_Cr, False)
             Return dsResult
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBranchWiseLockTransactionsList", gModuleName)
+            Throw LANVOVEXError(ex, "GetBranchWiseLockTransactionsList", gModuleName)
         Finally
             dClearing = Nothing
         End Try
@@ -459,7 +459,7 @@ Partial Public Class bClearingTransactions
             ProcessingClgThroughFileData = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ProcessingClgThroughFileData", gModuleName)
+            Throw LANVOVEXError(ex, "ProcessingClgThroughFileData", gModuleName)
         End Try
     End Function
 
@@ -520,7 +520,7 @@ Partial Public Class bClearingTransactions
 
             MarkEntriesThroughFileData = True
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkEntriesThroughFileData", gModuleName)
+            Throw LANVOVEXError(ex, "MarkEntriesThroughFileData", gModuleName)
         End Try
     End Function
 

@@ -105,7 +105,7 @@ Public Class bClientFollowUpMst
                     FollowupDate = GetDateForDB(.Item("FollowupDate"))
                     FollowupBy = IIf(IsDBNull(.Item("FollowupBy")), 0, .Item("FollowupBy"))
                 Catch ex As Exception
-                    Throw VSTLError(ex, "FillProperties", gModuleName)
+                    Throw LANVOVEXError(ex, "FillProperties", gModuleName)
                 End Try
             End With
         End If
@@ -129,7 +129,7 @@ Public Class bClientFollowUpMst
                 .Item("FollowupBy") = IIf(FollowupBy = 0, DBNull.Value, FollowupBy)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     Public Function GetRecord(ByVal pAuto As Integer) As Boolean
@@ -143,7 +143,7 @@ Public Class bClientFollowUpMst
             FillProperties()
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByVal UpDateMode As Enums.EnumClass.DataUpdateEnum) As Boolean
@@ -160,7 +160,7 @@ Public Class bClientFollowUpMst
                 rsMain.Rows.Add(rsMain.NewRow)
             End If
             FillRs()
-            ' Errors from the data layer are rethrown wrapped by VSTLError. A False result leaves
+            ' Errors from the data layer are rethrown wrapped by LANVOVEXError. A False result leaves
             ' the properties as the caller set them.
             InsertUpdateRecord = ObjData.InsertUpdateRecord(rsMain)
             If InsertUpdateRecord Then
@@ -169,7 +169,7 @@ Public Class bClientFollowUpMst
                 FillProperties()
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     Public Function GetList() As DataTable
@@ -177,7 +177,7 @@ Public Class bClientFollowUpMst
         Try
             GetList = ObjData.GetList
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 End Class

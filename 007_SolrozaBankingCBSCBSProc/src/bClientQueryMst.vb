@@ -231,7 +231,7 @@ Public Class bClientQueryMst
                     InspAuto = IIf(IsDBNull(.Item("InspAuto")), 0, .Item("InspAuto"))
                     AuditType = IIf(IsDBNull(.Item("AuditType")), 0, .Item("AuditType"))
                 Catch ex As Exception
-                    Throw VSTLError(ex, "FillProperties", gModuleName)
+                    Throw LANVOVEXError(ex, "FillProperties", gModuleName)
                 End Try
             End With
         End If
@@ -272,7 +272,7 @@ Public Class bClientQueryMst
                 .Item("AuditType") = AuditType
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     Public Function GetRecord(ByVal pAuto As Integer) As Boolean
@@ -286,7 +286,7 @@ Public Class bClientQueryMst
             FillProperties()
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByVal UpDateMode As Enums.EnumClass.DataUpdateEnum) As Boolean
@@ -303,7 +303,7 @@ Public Class bClientQueryMst
                 rsMain.Rows.Add(rsMain.NewRow)
             End If
             FillRs()
-            ' Data layer errors are rethrown wrapped by VSTLError with this method's name. A False
+            ' Data layer errors are rethrown wrapped by LANVOVEXError with this method's name. A False
             ' result leaves the properties untouched.
             InsertUpdateRecord = ObjData.InsertUpdateRecord(rsMain)
             If InsertUpdateRecord Then
@@ -312,7 +312,7 @@ Public Class bClientQueryMst
                 FillProperties()
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     Public Function GetList() As DataTable
@@ -320,7 +320,7 @@ Public Class bClientQueryMst
         Try
             GetList = ObjData.GetList
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -332,7 +332,7 @@ Public Class bClientQueryMst
         Try
             GetList = ObjData.GetList(pAcNo, pCustNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 

@@ -279,7 +279,7 @@ Public Class bClientShareTrans
                 TDBatchID = IIf(IsDBNull(.Rows(0)("TDBatchID")), 0, .Rows(0)("TDBatchID"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -318,7 +318,7 @@ Public Class bClientShareTrans
                 .Rows(0)("TDBatchID") = IIf(TDBatchID = 0, DBNull.Value, TDBatchID)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -335,7 +335,7 @@ Public Class bClientShareTrans
             End If
             ClientshareDB = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -368,7 +368,7 @@ Public Class bClientShareTrans
             DbClass = Nothing
             InsertUpdateRecord = blnUpCl
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -380,7 +380,7 @@ Public Class bClientShareTrans
             ' exception, never as False.
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextBatchNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetNextBatchNo", gModuleName)
         Finally
             DbClass = Nothing
         End Try
@@ -566,7 +566,7 @@ Public Class bClientShareTrans
             Loop
             PurchaseVoucherProcess = blnProcessOK
         Catch ex As Exception
-            Throw VSTLError(ex, "PurchaseVoucherProcess", gModuleName)
+            Throw LANVOVEXError(ex, "PurchaseVoucherProcess", gModuleName)
         Finally
             objDailyTrn = Nothing
         End Try
@@ -729,7 +729,7 @@ Public Class bClientShareTrans
             Loop
             SaleVoucherProcess = blnProcessOK
         Catch ex As Exception
-            Throw VSTLError(ex, "SalesVoucherProcess", gModuleName)
+            Throw LANVOVEXError(ex, "SalesVoucherProcess", gModuleName)
         Finally
             objDailyTrn = Nothing
         End Try

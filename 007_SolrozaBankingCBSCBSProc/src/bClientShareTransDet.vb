@@ -156,7 +156,7 @@ Public Class bClientShareTransDet
             End With
         Catch ex As Exception
             ' Errors are rethrown wrapped with the method and module name, not swallowed.
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -183,7 +183,7 @@ Public Class bClientShareTransDet
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -203,7 +203,7 @@ Public Class bClientShareTransDet
             End If
             objData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -237,7 +237,7 @@ Public Class bClientShareTransDet
             FillProperties()
             objData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 

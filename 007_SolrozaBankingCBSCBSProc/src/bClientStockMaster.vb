@@ -11,7 +11,7 @@ Public Class bClientStockMaster
     Inherits BusinessCommon
 
     ''' <summary>
-    ''' This name is passed to VSTLError, so wrapped errors name this class as their source.
+    ''' This name is passed to LANVOVEXError, so wrapped errors name this class as their source.
     ''' </summary>
     Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bClientStockMaster"
 
@@ -306,7 +306,7 @@ Public Class bClientStockMaster
     ''' <summary>
     ''' Copies row 0 into the properties. A null number becomes 0, a null string becomes "", and a
     ''' null date stays DBNull.Value. The table must hold at least one row; otherwise the row access
-    ''' throws, and the error is rethrown through VSTLError.
+    ''' throws, and the error is rethrown through LANVOVEXError.
     ''' </summary>
     Private Sub FillProperties()
         Try
@@ -345,7 +345,7 @@ Public Class bClientStockMaster
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -396,7 +396,7 @@ Public Class bClientStockMaster
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -414,7 +414,7 @@ Public Class bClientStockMaster
             rsData = iDataClass.GetList(mTerminalType, mDPId, mClientId)
             GetList = rsData
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             rsData1 = Nothing
             iDataClass = Nothing
@@ -444,7 +444,7 @@ Public Class bClientStockMaster
             End If
             iDataClass = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -468,7 +468,7 @@ Public Class bClientStockMaster
             End If
             iDataClass = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByScriptCode", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByScriptCode", gModuleName)
         End Try
     End Function
 
@@ -514,7 +514,7 @@ Public Class bClientStockMaster
 
             InsertUpdateRecord = OK
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -527,7 +527,7 @@ Public Class bClientStockMaster
             rsTrns = New dClientStockMaster().GetClientStockList(pDPID, pClientID)
             Return rsTrns
         Catch ex As Exception
-            Throw VSTLError(ex, "GetClientStockList", gModuleName)
+            Throw LANVOVEXError(ex, "GetClientStockList", gModuleName)
         End Try
     End Function
 End Class

@@ -143,7 +143,7 @@ Public Class bCollectorWorkDetail
                 AcNo = IIf(IsDBNull(.Rows(0).Item("AcNo")), 0, .Rows(0).Item("AcNo"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -173,13 +173,13 @@ Public Class bCollectorWorkDetail
                 .Rows(0).Item("AcNo") = AcNo
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     'common for all module in all project
     Public Function GetRecord(ByVal pCollid As Integer) As Boolean
         ' Returns False and sets message when no row matches. Any data-layer error is
-        ' rethrown, wrapped by VSTLError.
+        ' rethrown, wrapped by LANVOVEXError.
         Try
             Dim dAcMast As New Solroza.Banking.CBS.CBSData.dCollectorWorkDetail
             rsMain = dAcMast.GetRecord(pCollid, "")
@@ -192,7 +192,7 @@ Public Class bCollectorWorkDetail
                 GetRecord = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     'common for all module in all project
@@ -224,7 +224,7 @@ Public Class bCollectorWorkDetail
             dAcMast = Nothing
             Return flag
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 End Class

@@ -176,7 +176,7 @@ Public Class bCommBranchInWard
                 Indicator = IIf(IsDBNull(.Rows(0)("Indicator")), 0, .Rows(0)("Indicator"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -205,7 +205,7 @@ Public Class bCommBranchInWard
                 .Rows(0)("Indicator") = IIf(Indicator = 0, 0, Indicator)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -227,7 +227,7 @@ Public Class bCommBranchInWard
             End If
             db = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -263,7 +263,7 @@ Public Class bCommBranchInWard
             db = Nothing
             InsertUpdateRecord = blnVal
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -272,7 +272,7 @@ Public Class bCommBranchInWard
         Try
             AutoNo = db.GetAutoNo()
         Catch ex As Exception
-            Throw VSTLError(ex, "AutoNo", gModuleName)
+            Throw LANVOVEXError(ex, "AutoNo", gModuleName)
         Finally
             db = Nothing
         End Try
@@ -286,7 +286,7 @@ Public Class bCommBranchInWard
             dt = db.GetList
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             dt = Nothing
             db = Nothing
@@ -304,7 +304,7 @@ Public Class bCommBranchInWard
             dt = db.GetListAuthorised(pBranchCode, pSpr)
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             dt = Nothing
             db = Nothing
@@ -374,7 +374,7 @@ Public Class bCommBranchInWard
 
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "Pass", gModuleName)
+            Throw LANVOVEXError(ex, "Pass", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -406,7 +406,7 @@ Public Class bCommBranchInWard
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "Reject", gModuleName)
+            Throw LANVOVEXError(ex, "Reject", gModuleName)
         End Try
     End Function
 
@@ -430,7 +430,7 @@ Public Class bCommBranchInWard
             End With
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "ApplyServiceTaxLog", gModuleName)
+            Throw LANVOVEXError(ex, "ApplyServiceTaxLog", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -458,7 +458,7 @@ Public Class bCommBranchInWard
             End With
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "ApplyServiceTaxLog", gModuleName)
+            Throw LANVOVEXError(ex, "ApplyServiceTaxLog", gModuleName)
         End Try
     End Function
 
@@ -546,7 +546,7 @@ Public Class bCommBranchInWard
 
                 Return True
             Catch ex As Exception
-                Throw VSTLError(ex, "GenerateCommemoStockBranchInWardVoucher", gModuleName)
+                Throw LANVOVEXError(ex, "GenerateCommemoStockBranchInWardVoucher", gModuleName)
             End Try
         Finally
             bDailyTransactions = Nothing
@@ -608,7 +608,7 @@ Public Class bCommBranchInWard
 
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "Pass", gModuleName)
+            Throw LANVOVEXError(ex, "Pass", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -629,7 +629,7 @@ Public Class bCommBranchInWard
             End With
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "ApplyServiceTaxLog", gModuleName)
+            Throw LANVOVEXError(ex, "ApplyServiceTaxLog", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -643,7 +643,7 @@ Public Class bCommBranchInWard
             dt = db.GetTellerListAuthorised(pBranchCode, pSpr)
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             dt = Nothing
             db = Nothing
@@ -729,7 +729,7 @@ Public Class bCommBranchInWard
 
                 Return True
             Catch ex As Exception
-                Throw VSTLError(ex, "GenerateCommemoStockBranchInWardVoucher", gModuleName)
+                Throw LANVOVEXError(ex, "GenerateCommemoStockBranchInWardVoucher", gModuleName)
             End Try
 
         Finally

@@ -230,7 +230,7 @@ Public Class bCommemoCustIsuueTrn
                 Status = IIf(IsDBNull(.Rows(0).Item("Status")), 0, .Rows(0).Item("Status"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -261,7 +261,7 @@ Public Class bCommemoCustIsuueTrn
                 .Rows(0).Item("Status") = IIf(Status = 0, 0, Status)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -286,7 +286,7 @@ Public Class bCommemoCustIsuueTrn
 
             dbObj = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -312,7 +312,7 @@ Public Class bCommemoCustIsuueTrn
             FillProperties()
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordDaily", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordDaily", gModuleName)
         Finally
             dbObj = Nothing
         End Try
@@ -341,7 +341,7 @@ Public Class bCommemoCustIsuueTrn
             dbObj = Nothing
             InsertUpdateRecord = blnResult
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -375,7 +375,7 @@ Public Class bCommemoCustIsuueTrn
             UpdateBrStockDetail(BranchCode, CommemoCode, NoOfUnits)
             Return InsertUpdateRecord(DataUpdateEnum.duUpdate)
         Catch ex As Exception
-            Throw VSTLError(ex, "Pass", gModuleName)
+            Throw LANVOVEXError(ex, "Pass", gModuleName)
         End Try
     End Function
 
@@ -405,7 +405,7 @@ Public Class bCommemoCustIsuueTrn
             AuthoTime = Now
             Return InsertUpdateRecord(DataUpdateEnum.duUpdate)
         Catch ex As Exception
-            Throw VSTLError(ex, "Reject", gModuleName)
+            Throw LANVOVEXError(ex, "Reject", gModuleName)
         End Try
     End Function
 
@@ -454,7 +454,7 @@ Public Class bCommemoCustIsuueTrn
             ltrn = New bDailyTransactions
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateCommemoStockHoLost", gModuleName)
+            Throw LANVOVEXError(ex, "GenerateCommemoStockHoLost", gModuleName)
         Finally
             ltrn = Nothing
         End Try
@@ -469,7 +469,7 @@ Public Class bCommemoCustIsuueTrn
         Try
             Return dbObj.GetRecordByDailyAutoNo(DailyAutoNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByDailyAutoNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByDailyAutoNo", gModuleName)
         Finally
             dbObj = Nothing
         End Try
@@ -497,7 +497,7 @@ Public Class bCommemoCustIsuueTrn
         Catch ex As Exception
             ' Errors from this method are reported under the name ApplyServiceTaxLog. Search
             ' logs by that name, not UpdateBrStockDetail.
-            Throw VSTLError(ex, "ApplyServiceTaxLog", gModuleName)
+            Throw LANVOVEXError(ex, "ApplyServiceTaxLog", gModuleName)
         End Try
     End Function
 

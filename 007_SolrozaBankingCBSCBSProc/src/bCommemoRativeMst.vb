@@ -8,7 +8,7 @@ Imports System.Data
 ''' <summary>
 ''' Business object for one commemorative item. Its properties mirror the columns of row 0 of
 ''' rsMain. Loads and saves go through dCommemoRativeMst, and every failure is rethrown, wrapped by
-''' basGen.VSTLError with this module name.
+''' basGen.LANVOVEXError with this module name.
 ''' </summary>
 Public Class bCommemoRativeMst
     Inherits BusinessCommon
@@ -171,7 +171,7 @@ Public Class bCommemoRativeMst
                 LostPLAcno = VB.IIf(IsDBNull(.Rows(0)("LostPLAcno")), 0, .Rows(0)("LostPLAcno"))
             End With
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "FillProperties", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     Private Sub FillRs()
@@ -195,7 +195,7 @@ Public Class bCommemoRativeMst
                 .Rows(0)("LostPLAcno") = VB.IIf(LostPLAcno = 0, 0, LostPLAcno)
             End With
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "FillRs", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -209,7 +209,7 @@ Public Class bCommemoRativeMst
             vList = tmpList.GetList
             Return vList
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetList", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             vList = Nothing
             tmpList = Nothing
@@ -236,7 +236,7 @@ Public Class bCommemoRativeMst
             End If
             tmp = Nothing
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetRecord", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -269,7 +269,7 @@ Public Class bCommemoRativeMst
             FillProperties()
             dTemp = Nothing
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -280,7 +280,7 @@ Public Class bCommemoRativeMst
         Try
             AutoNo = tmp.GetAutoNo
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "AutoNo", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "AutoNo", gModuleName)
         Finally
             tmp = Nothing
         End Try
@@ -305,7 +305,7 @@ Public Class bCommemoRativeMst
             End If
             tmp = Nothing
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetRecordCode", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetRecordCode", gModuleName)
         End Try
     End Function
     Public Function GetCommemorativeView(ByVal pBranchCode As Integer, ByVal pCurrencyCode As String) As DataTable
@@ -313,7 +313,7 @@ Public Class bCommemoRativeMst
         Try
             dt = New dCommemoRativeMst().GetCommemorativeView(pBranchCode, pCurrencyCode)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetCommemorativeView", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetCommemorativeView", gModuleName)
         End Try
         Return dt
     End Function

@@ -6,7 +6,7 @@ Imports System.Data.SqlClient
 Imports System.Data
 ''' <summary>
 ''' Stock line of one commemorative item for a branch and teller. As in bCommemoRativeMst, the
-''' properties mirror row 0 of rsMain and errors are rethrown through basGen.VSTLError.
+''' properties mirror row 0 of rsMain and errors are rethrown through basGen.LANVOVEXError.
 ''' </summary>
 Public Class bCommemoStockDtl
     Inherits BusinessCommon
@@ -107,7 +107,7 @@ Public Class bCommemoStockDtl
                 Lost = VB.IIf(IsDBNull(.Rows(0)("Lost")), 0, .Rows(0)("Lost"))
             End With
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "FillProperties", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     Private Sub FillRs()
@@ -122,7 +122,7 @@ Public Class bCommemoStockDtl
                 .Rows(0)("Lost") = VB.IIf(Lost = 0, 0, Lost)
             End With
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "FillRs", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -146,7 +146,7 @@ Public Class bCommemoStockDtl
             End If
             tmp = Nothing
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetRecord", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -170,7 +170,7 @@ Public Class bCommemoStockDtl
             End If
             tmp = Nothing
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetRecord", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -201,7 +201,7 @@ Public Class bCommemoStockDtl
             FillProperties()
             dTemp = Nothing
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -216,7 +216,7 @@ Public Class bCommemoStockDtl
             vList = tmpList.GetList
             Return vList
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetList", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             vList = Nothing
             tmpList = Nothing

@@ -207,7 +207,7 @@ Public Class bCommemoStockLost
                 Me.Status = IIf(IsDBNull(.Rows(0).Item("Status")), 0, .Rows(0).Item("Status"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -233,7 +233,7 @@ Public Class bCommemoStockLost
                 .Rows(0).Item("Status") = IIf(Status = 0, 0, Status)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -253,7 +253,7 @@ Public Class bCommemoStockLost
             End If
             clsDCommemoStockLost = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef UpdateMode As Enums.EnumClass.DataUpdateEnum) As Boolean
@@ -283,7 +283,7 @@ Public Class bCommemoStockLost
             dCommemoStockLost = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -297,7 +297,7 @@ Public Class bCommemoStockLost
             AutoNo = dCommemoStockLost.GetAutoNo()
         Catch ex As Exception
 
-            Throw VSTLError(ex, "AutoNo", gModuleName)
+            Throw LANVOVEXError(ex, "AutoNo", gModuleName)
         Finally
             dCommemoStockLost = Nothing
         End Try
@@ -312,7 +312,7 @@ Public Class bCommemoStockLost
             rsTemp = dCommemoStockLost.GetList()
             Return rsTemp
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             rsTemp = Nothing
             dCommemoStockLost = Nothing
@@ -330,7 +330,7 @@ Public Class bCommemoStockLost
             rsTemp = dCommemoStockLost.GetListAuthorised(pBranchCode, pSpr)
             Return rsTemp
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             rsTemp = Nothing
             dCommemoStockLost = Nothing
@@ -401,7 +401,7 @@ Public Class bCommemoStockLost
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "Pass", gModuleName)
+            Throw LANVOVEXError(ex, "Pass", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -424,7 +424,7 @@ Public Class bCommemoStockLost
             UpdateHOStockDetail = True
 
         Catch ex As Exception
-                Throw VSTLError(ex, "ApplyServiceTaxLog", gModuleName)
+                Throw LANVOVEXError(ex, "ApplyServiceTaxLog", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -497,7 +497,7 @@ Public Class bCommemoStockLost
             GenerateCommemoStockBrLost = True
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateCommemoStockHoLost", gModuleName)
+            Throw LANVOVEXError(ex, "GenerateCommemoStockHoLost", gModuleName)
         Finally
             mlDailyTransactions = Nothing
         End Try
@@ -563,7 +563,7 @@ Public Class bCommemoStockLost
             GenerateCommemoStockHoLost = True
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateCommemoStockHoLost", gModuleName)
+            Throw LANVOVEXError(ex, "GenerateCommemoStockHoLost", gModuleName)
         Finally
             mlDailyTransactions = Nothing
         End Try
@@ -599,7 +599,7 @@ Public Class bCommemoStockLost
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "Reject", gModuleName)
+            Throw LANVOVEXError(ex, "Reject", gModuleName)
         End Try
     End Function
 

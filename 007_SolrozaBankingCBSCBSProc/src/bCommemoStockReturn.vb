@@ -202,7 +202,7 @@ Public Class bCommemoStockReturn
             Status = IIf(IsDBNull(rsTemp.Rows(0)("Status")), 0, rsTemp.Rows(0)("Status"))
             rsTemp = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -227,7 +227,7 @@ Public Class bCommemoStockReturn
             rsTemp.Rows(0)("Status") = IIf(Status = 0, 0, Status)
             rsTemp = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -251,7 +251,7 @@ Public Class bCommemoStockReturn
             End If
             objData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -283,7 +283,7 @@ Public Class bCommemoStockReturn
             Call FillProperties()
             objData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -292,7 +292,7 @@ Public Class bCommemoStockReturn
         Try
             AutoNo = objData.GetAutoNo()
         Catch ex As Exception
-            Throw VSTLError(ex, "AutoNo", gModuleName)
+            Throw LANVOVEXError(ex, "AutoNo", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -307,7 +307,7 @@ Public Class bCommemoStockReturn
             rsTemp = objData.GetList()
             GetList = rsTemp
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             rsTemp = Nothing
             objData = Nothing
@@ -322,7 +322,7 @@ Public Class bCommemoStockReturn
             rsTemp = objData.GetListAuthorised(pBranchCode, pSpr)
             GetListAuthorised = rsTemp
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             rsTemp = Nothing
             objData = Nothing
@@ -396,7 +396,7 @@ Public Class bCommemoStockReturn
                 strError = "Record Not Found" & "|"
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "Pass", gModuleName)
+            Throw LANVOVEXError(ex, "Pass", gModuleName)
         End Try
     End Function
 
@@ -421,7 +421,7 @@ Public Class bCommemoStockReturn
             End With
             UpdateHOStockDetail = True
         Catch ex As Exception
-            Throw VSTLError(ex, "ApplyServiceTaxLog", gModuleName)
+            Throw LANVOVEXError(ex, "ApplyServiceTaxLog", gModuleName)
 
         End Try
 
@@ -447,7 +447,7 @@ Public Class bCommemoStockReturn
             End With
             UpdateBrStockDetail = True
         Catch ex As Exception
-            Throw VSTLError(ex, "ApplyServiceTaxLog", gModuleName)
+            Throw LANVOVEXError(ex, "ApplyServiceTaxLog", gModuleName)
 
         End Try
 
@@ -523,7 +523,7 @@ Public Class bCommemoStockReturn
 
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateCommemoStockReturnHo", gModuleName)
+            Throw LANVOVEXError(ex, "GenerateCommemoStockReturnHo", gModuleName)
         Finally
             dailyTxn = Nothing
         End Try
@@ -557,7 +557,7 @@ Public Class bCommemoStockReturn
             End If
         Catch ex As Exception
 
-            Throw VSTLError(ex, "Reject", gModuleName)
+            Throw LANVOVEXError(ex, "Reject", gModuleName)
         End Try
     End Function
 End Class

@@ -193,7 +193,7 @@ Public Class bCommission
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
 
     End Sub
@@ -227,7 +227,7 @@ Public Class bCommission
                 .Rows(0).Item("Maximum") = IIf(Maximum = 0, 0, Maximum)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
 
     End Sub
@@ -237,7 +237,7 @@ Public Class bCommission
         Try
 
         Catch ex As Exception
-            Throw VSTLError(ex, "SaveAll", gModuleName)
+            Throw LANVOVEXError(ex, "SaveAll", gModuleName)
         End Try
 
     End Function
@@ -268,7 +268,7 @@ Public Class bCommission
                 GetMaxPatternCode = CType(rsMain.Rows(0).Item(0), Integer)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMaxPatternCode", gModuleName)
+            Throw LANVOVEXError(ex, "GetMaxPatternCode", gModuleName)
         Finally
             clsMain = Nothing
         End Try
@@ -294,7 +294,7 @@ Public Class bCommission
 
             GetRecord = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             clsMain = Nothing
         End Try
@@ -307,7 +307,7 @@ Public Class bCommission
             clsMain = New dCommission()
             AutoNo = clsMain.AutoNo()
         Catch ex As Exception
-            Throw VSTLError(ex, "AutoNo", gModuleName)
+            Throw LANVOVEXError(ex, "AutoNo", gModuleName)
         Finally
             clsMain = Nothing
         End Try
@@ -332,7 +332,7 @@ Public Class bCommission
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             clsMain = Nothing
         End Try
@@ -349,7 +349,7 @@ Public Class bCommission
             GetEmptyList = clsMain.GetEmptyList()
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             clsMain = Nothing
         End Try
@@ -372,7 +372,7 @@ Public Class bCommission
             Call FillProperties()
             GetRecordByAuto = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByAuto", gModuleName)
         Finally
             clsMain = Nothing
         End Try
@@ -397,7 +397,7 @@ Public Class bCommission
                 GetPatternList = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPatternList", gModuleName)
+            Throw LANVOVEXError(ex, "GetPatternList", gModuleName)
         Finally
             clsMain = Nothing
         End Try
@@ -428,7 +428,7 @@ Public Class bCommission
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckDuplicateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "CheckDuplicateRecord", gModuleName)
         Finally
             clsMain = Nothing
         End Try
@@ -475,7 +475,7 @@ Public Class bCommission
             Call FillRs()
             InsertUpdateRecord = clsMain.InsertUpdateRecord(rsMain)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             clsMain = Nothing
         End Try
@@ -502,7 +502,7 @@ Public Class bCommission
             clsMain = New dCommission()
             If rsMain Is Nothing Then rsMain = New DataTable
             ' If the pattern ID maps to no charge category, GetList returns Nothing and the
-            ' loop below fails; the error surfaces through VSTLError.
+            ' loop below fails; the error surfaces through LANVOVEXError.
             rsMain = Me.GetList(CType(pChargesPatternId, CBEnums.ChargesPatternIdEnum), pPatternName)
 
             ' Delete only marks a loaded row as Deleted and leaves it in Rows, so this loop
@@ -555,7 +555,7 @@ Public Class bCommission
             InsertUpdateRecord = clsMain.InsertUpdateRecord(rsMain)
             Return InsertUpdateRecord
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             clsMain = Nothing
         End Try
@@ -647,7 +647,7 @@ Public Class bCommission
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetChargesType_ID", gModuleName)
+            Throw LANVOVEXError(ex, "GetChargesType_ID", gModuleName)
         End Try
     End Function
 
@@ -666,7 +666,7 @@ Public Class bCommission
             Call GetChargesType_ID(chType, strChargesTP, shoChargesID)
             GetPatternName = clsMain.GetPatternName(strChargesTP, shoChargesID, iPatCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPatternName", gModuleName)
+            Throw LANVOVEXError(ex, "GetPatternName", gModuleName)
         End Try
     End Function
 

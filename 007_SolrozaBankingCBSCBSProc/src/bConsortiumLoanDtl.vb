@@ -8,7 +8,7 @@ Imports Solroza.Banking.CBS.Enums.EnumClass
 Public Class bConsortiumLoanDtl
     Inherits BusinessCommon
     ''' <summary>
-    ''' Passed to VSTLError together with the method name, so a wrapped error names this class
+    ''' Passed to LANVOVEXError together with the method name, so a wrapped error names this class
     ''' and the failing method.
     ''' </summary>
     Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bConsortiumLoanDtl"
@@ -183,7 +183,7 @@ Public Class bConsortiumLoanDtl
     ''' Requires rsMain to hold at least one row; callers reach this only after a row count
     ''' check or a save. For the text columns, LoanGiven, Spr and AuthoNode, DBNull becomes an
     ''' empty string or 0, which FillRs turns back into DBNull, so a load and save keeps those
-    ''' nulls. A missing column throws, wrapped by VSTLError.
+    ''' nulls. A missing column throws, wrapped by LANVOVEXError.
     ''' </summary>
     Private Sub FillProperties()
         Try
@@ -211,7 +211,7 @@ Public Class bConsortiumLoanDtl
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -246,7 +246,7 @@ Public Class bConsortiumLoanDtl
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -267,13 +267,13 @@ Public Class bConsortiumLoanDtl
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
     ''' Saves rsMain through the data layer, then reloads the properties from Rows(0), so values
     ''' the save leaves in that row, such as Auto, reach the caller. Returns the data layer's
-    ''' result; failures throw wrapped in VSTLError.
+    ''' result; failures throw wrapped in LANVOVEXError.
     ''' </summary>
     Public Function InsertUpdateRecord(ByRef UpdateMode As DataUpdateEnum) As Boolean
         Dim isSuccess As Boolean
@@ -299,7 +299,7 @@ Public Class bConsortiumLoanDtl
             objData = Nothing
             Return isSuccess
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -311,7 +311,7 @@ Public Class bConsortiumLoanDtl
         Try
             Return objData.GetList(pAcno)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             objData = Nothing
         End Try

@@ -109,7 +109,7 @@ Public Class bConsortiumMeetingDtl
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     Private Sub FillRs()
@@ -129,7 +129,7 @@ Public Class bConsortiumMeetingDtl
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -149,7 +149,7 @@ Public Class bConsortiumMeetingDtl
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -178,7 +178,7 @@ Public Class bConsortiumMeetingDtl
             objData = Nothing
             Return isSuccess
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     Public Function GetList(ByVal pAcno As Double) As DataTable
@@ -186,7 +186,7 @@ Public Class bConsortiumMeetingDtl
         Try
             Return objData.GetList(pAcno)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             objData = Nothing
         End Try

@@ -724,8 +724,8 @@ Public Class bConstituentBank
             End With
         Catch ex As Exception
             ' Any failure, such as a missing column or a value that cannot be converted, is
-            ' rethrown through VSTLError with the method name and gModuleName.
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            ' rethrown through LANVOVEXError with the method name and gModuleName.
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -804,7 +804,7 @@ Public Class bConstituentBank
                 .Rows(0).Item("IsMas") = IsMas
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -815,7 +815,7 @@ Public Class bConstituentBank
         Try
             Return GetRecord(PrimKey, 0)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
 
         End Try
@@ -836,7 +836,7 @@ Public Class bConstituentBank
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             Ob = Nothing
         End Try
@@ -873,7 +873,7 @@ Public Class bConstituentBank
             InsertUpdateRecord = Ret
             Ob = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -913,7 +913,7 @@ Public Class bConstituentBank
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "PassReject", gModuleName)
+            Throw LANVOVEXError(ex, "PassReject", gModuleName)
         End Try
     End Function
 
@@ -926,7 +926,7 @@ Public Class bConstituentBank
             Ob = New dConstituentBank
             GetList = Ob.GetList(SelectionCriteria)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             Ob = Nothing
         End Try
@@ -947,7 +947,7 @@ Public Class bConstituentBank
                 GetRecordByGlAcNo = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByGlAcNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByGlAcNo", gModuleName)
         Finally
             Ob = Nothing
         End Try
@@ -962,7 +962,7 @@ Public Class bConstituentBank
             Ob = New dConstituentBank
             GetAutoNo = Ob.GetAutoNo()
         Catch ex As Exception
-            Throw VSTLError(ex, "AutoNo", gModuleName)
+            Throw LANVOVEXError(ex, "AutoNo", gModuleName)
         Finally
             Ob = Nothing
         End Try
@@ -977,7 +977,7 @@ Public Class bConstituentBank
             Ob = New dConstituentBank
             GetListByConstBankListForMAS_AIMAS = Ob.GetListByConstBankListForMAS_AIMAS(mMAS)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByConstBankListForMAS_AIMAS", gModuleName)
+            Throw LANVOVEXError(ex, "GetListByConstBankListForMAS_AIMAS", gModuleName)
         Finally
             Ob = Nothing
         End Try

@@ -392,7 +392,7 @@ Public Class bConstituentBranch : Inherits BusinessCommon
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
 
     End Sub
@@ -444,7 +444,7 @@ Public Class bConstituentBranch : Inherits BusinessCommon
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
 
     End Sub
@@ -453,14 +453,14 @@ Public Class bConstituentBranch : Inherits BusinessCommon
         Try
 
         Catch ex As Exception
-            Throw VSTLError(ex, "SaveAll", gModuleName)
+            Throw LANVOVEXError(ex, "SaveAll", gModuleName)
         End Try
 
     End Sub
 
     ''' <summary>
     ''' Returns False and leaves the properties untouched when no row matches. A bank code outside
-    ''' the Short range throws an OverflowException in CShort, which is rethrown through VSTLError.
+    ''' the Short range throws an OverflowException in CShort, which is rethrown through LANVOVEXError.
     ''' </summary>
     Public Function GetRecord(ByVal BankCode As Integer, ByVal BranchCode As Integer) As Boolean
         Dim mData As dConstituentBranch
@@ -475,7 +475,7 @@ Public Class bConstituentBranch : Inherits BusinessCommon
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             mData = Nothing
         End Try
@@ -484,7 +484,7 @@ Public Class bConstituentBranch : Inherits BusinessCommon
 
     ''' <summary>
     ''' Thin pass-throughs to the data layer. mData is released in Finally, and any error is
-    ''' rethrown through VSTLError with this module name.
+    ''' rethrown through LANVOVEXError with this module name.
     ''' </summary>
     Public Function GetListWithAcNoBankCode() As DataTable
         Dim mData As dConstituentBranch
@@ -492,7 +492,7 @@ Public Class bConstituentBranch : Inherits BusinessCommon
             mData = New dConstituentBranch
             Return mData.GetListWithAcNoBankCode()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListWithAcNoBankCode", gModuleName)
+            Throw LANVOVEXError(ex, "GetListWithAcNoBankCode", gModuleName)
         Finally
             mData = Nothing
         End Try
@@ -503,7 +503,7 @@ Public Class bConstituentBranch : Inherits BusinessCommon
             mData = New dConstituentBranch
             Return mData.GetListByConstBankCode(pConstBankCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByConstBankCode", gModuleName)
+            Throw LANVOVEXError(ex, "GetListByConstBankCode", gModuleName)
         Finally
             mData = Nothing
         End Try
@@ -517,7 +517,7 @@ Public Class bConstituentBranch : Inherits BusinessCommon
             mData = New dConstituentBranch
             Return mData.GetListByConstBankCodeForMAS_AIMAS(pConstBankCode, mMAS)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByConstBankCodeForMAS_IMAS", gModuleName)
+            Throw LANVOVEXError(ex, "GetListByConstBankCodeForMAS_IMAS", gModuleName)
         Finally
             mData = Nothing
         End Try
@@ -555,7 +555,7 @@ Public Class bConstituentBranch : Inherits BusinessCommon
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             mData = Nothing
 
@@ -595,7 +595,7 @@ Public Class bConstituentBranch : Inherits BusinessCommon
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "PassReject", gModuleName)
+            Throw LANVOVEXError(ex, "PassReject", gModuleName)
         End Try
 
     End Function
@@ -611,7 +611,7 @@ Public Class bConstituentBranch : Inherits BusinessCommon
             mData = New dConstituentBranch
             Return mData.GetAutoNo()
         Catch ex As Exception
-            Throw VSTLError(ex, "AutoNo", gModuleName)
+            Throw LANVOVEXError(ex, "AutoNo", gModuleName)
         Finally
             mData = Nothing
         End Try

@@ -257,7 +257,7 @@ Public Class bConstituentDDChq
             PaidFromBranch = IIf(IsDBNull(dset.Rows(0).Item("PaidFromBranch")), 0, dset.Rows(0).Item("PaidFromBranch"))
             dset = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -294,7 +294,7 @@ Public Class bConstituentDDChq
             rs.Rows(0).Item("PaidFromBranch") = IIf(IsDBNull(PaidFromBranch), DBNull.Value, PaidFromBranch)
             rs = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -312,7 +312,7 @@ Public Class bConstituentDDChq
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             rsData = Nothing
         End Try
@@ -352,7 +352,7 @@ Public Class bConstituentDDChq
             End If
             Return Result
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             rsData = Nothing
         End Try
@@ -370,7 +370,7 @@ Public Class bConstituentDDChq
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByInstrumentNumber", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByInstrumentNumber", gModuleName)
         Finally
             rsData = Nothing
         End Try
@@ -407,7 +407,7 @@ Public Class bConstituentDDChq
             End If
 
             ' CShort throws OverflowException above 32767. For example, ConstBkCode 40000 never
-            ' reaches the lookup and surfaces through VSTLError instead of as a message.
+            ' reaches the lookup and surfaces through LANVOVEXError instead of as a message.
             If bConstituentBank.GetRecord(CShort(ConstBkCode)) = False Then
                 ErrorStr += GetBusinessMessage(BusinessResource.CommonResource, "Msg0394") & "|" 'Invalid ConstBkCode
                 Result = False
@@ -421,7 +421,7 @@ Public Class bConstituentDDChq
             Return Result
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         Finally
             bConstituentBank = Nothing
             bConstituentBranch = Nothing

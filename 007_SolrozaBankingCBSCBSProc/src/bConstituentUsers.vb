@@ -125,7 +125,7 @@ Public Class bConstituentUsers
                 Status = IIf(IsDBNull(.Rows(0).Item("Status")), 0, .Rows(0).Item("Status"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -149,7 +149,7 @@ Public Class bConstituentUsers
                 .Rows(0).Item("Status") = IIf(Status = 0, DBNull.Value, Status)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -167,7 +167,7 @@ Public Class bConstituentUsers
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             myData = Nothing
         End Try
@@ -201,7 +201,7 @@ Public Class bConstituentUsers
             If InsertUpdateRecord Then
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -235,7 +235,7 @@ Public Class bConstituentUsers
                 myImage = Image.FromStream(myImageStream)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "FillImageFromRS", gModuleName)
+            Throw LANVOVEXError(ex, "FillImageFromRS", gModuleName)
         End Try
     End Sub
 
@@ -245,7 +245,7 @@ Public Class bConstituentUsers
             myData = New dConstituentUsers
             IsDuplicate = myData.IsDuplicate(pConstBank, pUserId)
         Catch ex As Exception
-            Throw VSTLError(ex, "IsDuplicate", gModuleName)
+            Throw LANVOVEXError(ex, "IsDuplicate", gModuleName)
         Finally
             myData = Nothing
         End Try
@@ -264,7 +264,7 @@ Public Class bConstituentUsers
                 GetUnauthorisedUsersList = myData.GetUnauthorisedUsersList("")
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnauthorisedUsersList", gModuleName)
+            Throw LANVOVEXError(ex, "GetUnauthorisedUsersList", gModuleName)
         Finally
             myData = Nothing
         End Try
@@ -287,7 +287,7 @@ Public Class bConstituentUsers
                 Pass = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "Pass", gModuleName)
+            Throw LANVOVEXError(ex, "Pass", gModuleName)
         End Try
     End Function
 
@@ -304,7 +304,7 @@ Public Class bConstituentUsers
                 Reject = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "Reject", gModuleName)
+            Throw LANVOVEXError(ex, "Reject", gModuleName)
         End Try
     End Function
 

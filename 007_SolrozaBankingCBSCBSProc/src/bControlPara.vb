@@ -32,7 +32,7 @@ Public Class bControlPara
             obj = New CBSData.dControlPara
             GetParaList = obj.GetParaList(strSQL)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetParaList", gModuleName)
+            Throw LANVOVEXError(ex, "GetParaList", gModuleName)
         Finally
             obj = Nothing
         End Try
@@ -58,7 +58,7 @@ Public Class bControlPara
             rsTemp = obj.GetParaList(lSQL)
             GetBranchList = rsTemp
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBranchList", gModuleName)
+            Throw LANVOVEXError(ex, "GetBranchList", gModuleName)
         End Try
     End Function
 
@@ -79,7 +79,7 @@ Public Class bControlPara
             Dim rsTemp As DataTable = obj.GetParaList(lSQL)
             GetHolSetUpList = rsTemp
         Catch ex As Exception
-            Throw VSTLError(ex, "GetHolSetUpList", gModuleName)
+            Throw LANVOVEXError(ex, "GetHolSetUpList", gModuleName)
         End Try
     End Function
 
@@ -96,7 +96,7 @@ Public Class bControlPara
             Dim rsTemp As DataTable = obj.GetParaList(lSQL)
             GetPLRRate = rsTemp
         Catch ex As Exception
-            Throw VSTLError(ex, "GetHolSetUpList", gModuleName)
+            Throw LANVOVEXError(ex, "GetHolSetUpList", gModuleName)
         End Try
     End Function
 
@@ -115,7 +115,7 @@ Public Class bControlPara
             Dim rsTemp As DataTable = obj.GetParaList(lSQL)
             GetFLDSIQ = rsTemp
         Catch ex As Exception
-            Throw VSTLError(ex, "GetHolSetUpList", gModuleName)
+            Throw LANVOVEXError(ex, "GetHolSetUpList", gModuleName)
         End Try
     End Function
 
@@ -129,7 +129,7 @@ Public Class bControlPara
             Dim rsTemp As DataTable = obj.GetParaList(lSQL)
             GetITRate = rsTemp
         Catch ex As Exception
-            Throw VSTLError(ex, "GetHolSetUpList", gModuleName)
+            Throw LANVOVEXError(ex, "GetHolSetUpList", gModuleName)
         End Try
     End Function
 
@@ -145,7 +145,7 @@ Public Class bControlPara
             Dim rsTemp As DataTable = obj.GetParaList(lSQL)
             GetTDRate = rsTemp
         Catch ex As Exception
-            Throw VSTLError(ex, "GetHolSetUpList", gModuleName)
+            Throw LANVOVEXError(ex, "GetHolSetUpList", gModuleName)
         End Try
     End Function
 
@@ -159,7 +159,7 @@ Public Class bControlPara
             Dim rsTemp As DataTable = obj.GetParaList(lSQL)
             GetCreditRate = rsTemp
         Catch ex As Exception
-            Throw VSTLError(ex, "GetHolSetUpList", gModuleName)
+            Throw LANVOVEXError(ex, "GetHolSetUpList", gModuleName)
         End Try
     End Function
 

@@ -129,7 +129,7 @@ Public Class bControllingBranchMaster
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -151,7 +151,7 @@ Public Class bControllingBranchMaster
             dr.Item("ControllingGroup") = IIf(ControllingGroup = 0, DBNull.Value, ControllingGroup)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -169,7 +169,7 @@ Public Class bControllingBranchMaster
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             myData = Nothing
         End Try
@@ -205,7 +205,7 @@ Public Class bControllingBranchMaster
                 Call FillProperties()
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             myData = Nothing
         End Try
@@ -219,7 +219,7 @@ Public Class bControllingBranchMaster
             myDT = myData.GetList(BranchCode)
             GetList = myDT
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         Finally
             myData = Nothing
             myDT = Nothing
@@ -232,7 +232,7 @@ Public Class bControllingBranchMaster
             myData = New dControllingBranchMaster
             CheckDuplicate = myData.CheckDuplicate(BranchCode, TokenNum)
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckDuplicate", g_modName)
+            Throw LANVOVEXError(ex, "CheckDuplicate", g_modName)
         Finally
             myData = Nothing
         End Try
@@ -244,7 +244,7 @@ Public Class bControllingBranchMaster
             objData = New dControllingBranchMaster
             DeleteRecord = objData.DeleteRecord(BranchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteRecord", g_modName)
+            Throw LANVOVEXError(ex, "DeleteRecord", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -281,7 +281,7 @@ Public Class bControllingBranchMaster
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
         End Try
     End Function
 

@@ -57,7 +57,7 @@ Public Class bCotMaster
                 COTNumber = IIf(IsDBNull(.Rows(0).Item("COTNumber")) = True, 0, .Rows(0).Item("COTNumber"))
             End With
         Catch ex As Exception
-			Throw VSTLError(ex, "FillProperties", gModuleName)
+			Throw LANVOVEXError(ex, "FillProperties", gModuleName)
 		End Try
 	End Sub
 	
@@ -73,7 +73,7 @@ Public Class bCotMaster
                 .Rows(0).Item("COTNumber") = IIf(COTNumber = 0, System.DBNull.Value, COTNumber)
             End With
         Catch ex As Exception
-			Throw VSTLError(ex, "FillRs", gModuleName)
+			Throw LANVOVEXError(ex, "FillRs", gModuleName)
 		End Try
 	End Sub
 	
@@ -91,7 +91,7 @@ Public Class bCotMaster
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             obj = Nothing
         End Try
@@ -113,7 +113,7 @@ Public Class bCotMaster
             FillRs()
             InsertUpdateRecord = obj.InsertUpdateRecord(rsMain)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             obj = Nothing
         End Try
@@ -136,7 +136,7 @@ Public Class bCotMaster
 			End If
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "fGetNextCOTNumber", gModuleName)
+			Throw LANVOVEXError(ex, "fGetNextCOTNumber", gModuleName)
 		End Try
 	End Function
 	
@@ -167,7 +167,7 @@ Public Class bCotMaster
 			End If
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "fSetNextCOTNumber", gModuleName)
+			Throw LANVOVEXError(ex, "fSetNextCOTNumber", gModuleName)
 		End Try
 	End Function
 	
@@ -177,7 +177,7 @@ Public Class bCotMaster
 		Try
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "SaveAll", gModuleName)
+			Throw LANVOVEXError(ex, "SaveAll", gModuleName)
 		End Try
 	End Function
 End Class

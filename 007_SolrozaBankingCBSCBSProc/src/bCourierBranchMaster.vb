@@ -9,7 +9,7 @@ Public Class bCourierBranchMaster
     Inherits BusinessCommon
 
     ''' <summary>
-    ''' Passed to VSTLError with the method name so wrapped errors show which class and method
+    ''' Passed to LANVOVEXError with the method name so wrapped errors show which class and method
     ''' failed.
     ''' </summary>
     Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bCourierBranchMaster"
@@ -266,7 +266,7 @@ Public Class bCourierBranchMaster
                 CorrDate = GetDateForDB(.Rows(0)("CorrDate"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -300,12 +300,12 @@ Public Class bCourierBranchMaster
                 .Rows(0)("CorrDate") = GetDateForDB(CorrDate)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
     ''' <summary>
-    ''' Every failure is rethrown through VSTLError, so callers get the wrapped error and not
+    ''' Every failure is rethrown through LANVOVEXError, so callers get the wrapped error and not
     ''' the raw one.
     ''' </summary>
     Public Function GetList() As Data.DataTable
@@ -316,7 +316,7 @@ Public Class bCourierBranchMaster
             rsList = dCourierBranchMaster.GetList
             Return rsList
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             ' Clearing the local in Finally does not change the table that Return has already
             ' handed back.
@@ -333,7 +333,7 @@ Public Class bCourierBranchMaster
             rsList = dCourierBranchMaster.GetList(CourierCode)
             Return rsList
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             rsList = Nothing
             dCourierBranchMaster = Nothing
@@ -362,7 +362,7 @@ Public Class bCourierBranchMaster
             End If
             dCourierBranchMaster = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -400,7 +400,7 @@ Public Class bCourierBranchMaster
             dCourierBranchMaster = Nothing
             Return bResult
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -413,7 +413,7 @@ Public Class bCourierBranchMaster
         Try
             AutoNo = dCourierBranchMaster.GetAutoNo(pCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "AutoNo", gModuleName)
+            Throw LANVOVEXError(ex, "AutoNo", gModuleName)
         Finally
             dCourierBranchMaster = Nothing
         End Try

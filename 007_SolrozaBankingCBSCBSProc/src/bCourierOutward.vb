@@ -353,7 +353,7 @@ Public Class bCourierOutward
             FillProperties(rsMain.Rows(0))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -446,7 +446,7 @@ Public Class bCourierOutward
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -460,7 +460,7 @@ Public Class bCourierOutward
             FillRs(rsMain.Rows(0))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -593,7 +593,7 @@ Public Class bCourierOutward
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -641,7 +641,7 @@ Public Class bCourierOutward
             If ErrorStr.Trim.Length = 0 Then IsValid = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         Finally
             objCourierMaster = Nothing
             objCourierBranchMaster = Nothing
@@ -667,7 +667,7 @@ Public Class bCourierOutward
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -702,7 +702,7 @@ Public Class bCourierOutward
             InsertUpdateRecord = objData.InsertUpdateRecord(rsMain)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -713,7 +713,7 @@ Public Class bCourierOutward
             RecordExists = objData.RecordExists(pCourierCode, pPODNo)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordExists", gModuleName)
+            Throw LANVOVEXError(ex, "RecordExists", gModuleName)
         End Try
     End Function
 
@@ -727,7 +727,7 @@ Public Class bCourierOutward
             DeleteRecord = objData.DeleteRecord(pCourierCode, pPODNo)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteRecord", gModuleName)
+            Throw LANVOVEXError(ex, "DeleteRecord", gModuleName)
         End Try
     End Function
 

@@ -325,7 +325,7 @@ Public Class bCreditRatePattern
 
             ' Under Option Strict Off, IIf returns Object and the value is converted late. A
             ' stored value outside the property's type range, such as a code too large for Short,
-            ' throws here and is wrapped by VSTLError.
+            ' throws here and is wrapped by LANVOVEXError.
             Me.Code = IIf(IsDBNull(objRS.Rows(0)("Code")), 0, objRS.Rows(0)("Code"))
             Me.Description = IIf(IsDBNull(objRS.Rows(0)("Description")), "", objRS.Rows(0)("Description"))
             ' Unlike the numeric fields, missing dates keep DBNull.Value rather than a default, so
@@ -363,7 +363,7 @@ Public Class bCreditRatePattern
 
             objRS = Nothing
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "FillProperties", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -419,7 +419,7 @@ Public Class bCreditRatePattern
             objRsRow("SeniorCitizen") = IIf(Me.SeniorCitizen = Nothing, 0, Me.SeniorCitizen)
             objRsRow("IslamicBanking") = Me.IslamicBanking
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "FillRs", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -440,7 +440,7 @@ Public Class bCreditRatePattern
             End If
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetRecord", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetRecord", gModuleName)
 
         Finally
             objData = Nothing
@@ -454,7 +454,7 @@ Public Class bCreditRatePattern
             GetAllRecordForPatternNo = objData.GetAllRecordForPatternNo(intPatternCd, "")
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetAllRecordForPatternNo", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetAllRecordForPatternNo", gModuleName)
 
         Finally
             objData = Nothing
@@ -525,7 +525,7 @@ Public Class bCreditRatePattern
             End If
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 
         Finally
             objData = Nothing
@@ -550,7 +550,7 @@ Public Class bCreditRatePattern
             End If
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetRecordByConditional", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetRecordByConditional", gModuleName)
 
         Finally
             objData = Nothing
@@ -569,7 +569,7 @@ Public Class bCreditRatePattern
             GetList = objData.GetList(custId)
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetList", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetList", gModuleName)
 
         Finally
             objData = Nothing
@@ -583,7 +583,7 @@ Public Class bCreditRatePattern
             GetCreditPatternCompWithCust = objData.GetCreditPatternCompWithCust()
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetCreditPatternCompWithCust", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetCreditPatternCompWithCust", gModuleName)
 
         Finally
             objData = Nothing
@@ -598,7 +598,7 @@ Public Class bCreditRatePattern
             GetListForCreditPattern = objData.GetListForCreditPattern(category)
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetListForCreditPattern", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetListForCreditPattern", gModuleName)
 
         Finally
             objData = Nothing
@@ -663,7 +663,7 @@ Public Class bCreditRatePattern
 
             End If
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "UpdateDateAndRateChange", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "UpdateDateAndRateChange", gModuleName)
         End Try
         ' This overwrites every earlier value of the result, so the function returns True only
         ' when both the close and the insert succeed. When no record is found it returns False and
@@ -678,7 +678,7 @@ Public Class bCreditRatePattern
             GetValidPatternList = objData.GetValidPatternList(vrWorkingDate)
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetValidPatternList", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetValidPatternList", gModuleName)
 
         Finally
             objData = Nothing
@@ -696,7 +696,7 @@ Public Class bCreditRatePattern
             GetValidPatternListSavCurr = objData.GetValidPatternListSavCurr(vrWorkingDate, pSavCur, custId, IslamicBanking)
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetValidPatternList", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetValidPatternList", gModuleName)
 
         Finally
             objData = Nothing
@@ -706,7 +706,7 @@ Public Class bCreditRatePattern
     ''' <summary>
     ''' Returns "" when the table is Nothing, empty, or has a DBNull description. CShort throws for
     ''' text that is not a number or is outside the Short range, and that error is wrapped by
-    ''' VSTLError.
+    ''' LANVOVEXError.
     ''' </summary>
     Public Function GetDescForPatternNo(ByVal pPatternId As String) As String
 
@@ -723,7 +723,7 @@ Public Class bCreditRatePattern
 
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetValidPatternList", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetValidPatternList", gModuleName)
 
         Finally
             objRS = Nothing
@@ -938,7 +938,7 @@ Public Class bCreditRatePattern
                 End If
             End With
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "RecordChanges", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "RecordChanges", gModuleName)
         Finally
             ' objHist is cleared after every run, so the next call starts with a fresh
             ' bChangeHistory.

@@ -78,7 +78,7 @@ Public Class bCurrWiseBranchDtl
                 ReceivedGLACNO = IIf(IsDBNull(.Rows(0).Item("ReceivedGLACNO")), 0, .Rows(0).Item("ReceivedGLACNO"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -100,7 +100,7 @@ Public Class bCurrWiseBranchDtl
             dr.Item("ReceivedGLACNO") = IIf(ReceivedGLACNO = Nothing, DBNull.Value, ReceivedGLACNO)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -118,7 +118,7 @@ Public Class bCurrWiseBranchDtl
             End If
             Return False
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             lClearData = Nothing
         End Try
@@ -147,7 +147,7 @@ Public Class bCurrWiseBranchDtl
             lResult = lClearData.InsertUpdateRecord(rsMain)
             Return lResult
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             lClearData = Nothing
         End Try

@@ -6,13 +6,13 @@ Imports Solroza.Banking.CBS.CBSData
 ''' <summary>
 ''' Business object for one currency master row. The properties hold the values being edited. rsMain
 ''' row 0 holds the values as loaded until FillRs overwrites them just before the save. Every public
-''' method wraps its errors through VSTLError with its own name and gModuleName.
+''' method wraps its errors through LANVOVEXError with its own name and gModuleName.
 ''' </summary>
 Public Class bCurrency
     Inherits BusinessCommon
     Implements IDisposable
     ''' <summary>
-    ''' Module tag passed to VSTLError with every rethrown error.
+    ''' Module tag passed to LANVOVEXError with every rethrown error.
     ''' </summary>
     Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bCurrency"
     Private mvarCode As String 'local copy
@@ -171,7 +171,7 @@ Public Class bCurrency
                 Call ADDChangeHistory(9999, "Currency", "NumCode", NumCode, "New Currency " & NumCode & "-" & mvarCode, NumCode, 0, mvarOperator, mvarSupervisor, 1, CorrectedNode, NumCode, 0, Nothing, AuthoNode, 0)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             dCurr = Nothing
             objBankParameters = Nothing
@@ -184,7 +184,7 @@ Public Class bCurrency
     ''' change-history entry for each field that differs. The locals carry a "New" prefix, but they
     ''' are read from the row and so hold the stored values, which the entries label "Old". The
     ''' properties supply the "New" side. rsMain must hold at least one row, otherwise Rows(0)
-    ''' throws and the error is rethrown through VSTLError.
+    ''' throws and the error is rethrown through LANVOVEXError.
     ''' </summary>
     Private Sub RecordChanges()
         Try
@@ -596,7 +596,7 @@ Public Class bCurrency
             tdatnewRow = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
 
     End Sub
@@ -1139,7 +1139,7 @@ Public Class bCurrency
             objCurrency = New CBSData.dCurrency
             GetList = objCurrency.GetList(pInclDeletedCurrency, blnoderbynumcode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             objCurrency = Nothing
         End Try
@@ -1150,7 +1150,7 @@ Public Class bCurrency
             objCurrency = New CBSData.dCurrency
             GetListForTrfBatch = objCurrency.GetListForTrfBatch()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             objCurrency = Nothing
         End Try
@@ -1238,7 +1238,7 @@ Public Class bCurrency
                 rsRow.Item("RTGSInAcNo") = mvarRTGSInAcNo
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         Finally
             rsRow = Nothing
         End Try
@@ -1265,7 +1265,7 @@ Public Class bCurrency
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             objCurrency = Nothing
         End Try
@@ -1288,7 +1288,7 @@ Public Class bCurrency
                 GetRecordByNumCode = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByNumCode", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByNumCode", gModuleName)
         Finally
             objCurrency = Nothing
         End Try
@@ -1373,7 +1373,7 @@ Public Class bCurrency
                 mvarRTGSInAcNo = IIf(IsDBNull(objRow.Item("RTGSInAcNo")), 0, objRow.Item("RTGSInAcNo"))
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         Finally
             objRow = Nothing
         End Try
@@ -1388,7 +1388,7 @@ Public Class bCurrency
             objCurrency = New CBSData.dCurrency
             GetListForCurrencyConv = objCurrency.GetListForCurrencyConv(pblnOnlyOthCurrencies)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForCurrencyConv", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForCurrencyConv", gModuleName)
         Finally
             objCurrency = Nothing
         End Try
@@ -1399,7 +1399,7 @@ Public Class bCurrency
             objCurrency = New CBSData.dCurrency
             GetListForCableRateEntry = objCurrency.GetListForCableRateEntry()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForCableRateEntry", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForCableRateEntry", gModuleName)
         Finally
             objCurrency = Nothing
         End Try
@@ -1412,7 +1412,7 @@ Public Class bCurrency
             Dim objCurrency As New CBSData.dCurrency
             CheckBaseCurrency = objCurrency.CheckBaseCurrency(pCurrencyCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckBaseCurrency", gModuleName)
+            Throw LANVOVEXError(ex, "CheckBaseCurrency", gModuleName)
         End Try
     End Function
     ''' <summary>

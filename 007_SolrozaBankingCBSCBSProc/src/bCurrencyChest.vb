@@ -300,7 +300,7 @@ Public Class bCurrencyChest : Inherits BusinessCommon
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -337,7 +337,7 @@ Public Class bCurrencyChest : Inherits BusinessCommon
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -385,7 +385,7 @@ Public Class bCurrencyChest : Inherits BusinessCommon
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -428,7 +428,7 @@ Public Class bCurrencyChest : Inherits BusinessCommon
             DAL = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 
         End Try
     End Function
@@ -442,7 +442,7 @@ Public Class bCurrencyChest : Inherits BusinessCommon
             AutoNo = DAL.GetAutoNo
 
         Catch ex As Exception
-            Throw VSTLError(ex, "AutoNo", gModuleName)
+            Throw LANVOVEXError(ex, "AutoNo", gModuleName)
 
         Finally
             DAL = Nothing
@@ -463,7 +463,7 @@ Public Class bCurrencyChest : Inherits BusinessCommon
             InsertUpdateRecordTrans = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 
         End Try
     End Function

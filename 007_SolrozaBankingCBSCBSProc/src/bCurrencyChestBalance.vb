@@ -12,7 +12,7 @@ Public Class bCurrencyChestBalance
     Inherits BusinessCommon
 
     ''' <summary>
-    ''' This name is passed to VSTLError so that errors can be traced to this class.
+    ''' This name is passed to LANVOVEXError so that errors can be traced to this class.
     ''' </summary>
     Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bCurrencyChestBalance"
 
@@ -471,9 +471,9 @@ Public Class bCurrencyChestBalance
             rs = Nothing
             Return RetVal
         Catch ex As Exception
-            ' Failures are rethrown through VSTLError with the method and module names, so callers
+            ' Failures are rethrown through LANVOVEXError with the method and module names, so callers
             ' never get a raw exception from here.
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
 
     End Function
@@ -524,7 +524,7 @@ Public Class bCurrencyChestBalance
 
             Return RetVal
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
 
     End Function

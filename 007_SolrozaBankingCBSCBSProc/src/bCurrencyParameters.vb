@@ -77,7 +77,7 @@ Public Class bCurrencyParameters : Inherits BusinessCommon
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
 
         Finally
             rw = Nothing
@@ -105,7 +105,7 @@ Public Class bCurrencyParameters : Inherits BusinessCommon
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
 
         Finally
             rw = Nothing
@@ -133,7 +133,7 @@ Public Class bCurrencyParameters : Inherits BusinessCommon
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
 
         Finally
             DAL = Nothing
@@ -171,7 +171,7 @@ Public Class bCurrencyParameters : Inherits BusinessCommon
             Return Existing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 
         Finally
             DAL = Nothing
@@ -186,7 +186,7 @@ Public Class bCurrencyParameters : Inherits BusinessCommon
             GetCurrencyDetailsForOTT = DAL.GetCurrencyDetailsForOTT(pDrAcNo, pCurrencyCode)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCurrencyDetailsForOTT", gModuleName)
+            Throw LANVOVEXError(ex, "GetCurrencyDetailsForOTT", gModuleName)
         Finally
             DAL = Nothing
         End Try
@@ -203,7 +203,7 @@ Public Class bCurrencyParameters : Inherits BusinessCommon
             GetDataForCrossCurrencyVouchers = DAL.GetDataForCrossCurrencyVouchers(pDrAcNo, pCrAcNo, pType, pBuyingRate, pSellingRate)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDataForCrossCurrencyVouchers", gModuleName)
+            Throw LANVOVEXError(ex, "GetDataForCrossCurrencyVouchers", gModuleName)
 
         Finally
             DAL = Nothing

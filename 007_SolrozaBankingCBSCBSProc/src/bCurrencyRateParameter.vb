@@ -6,7 +6,7 @@ Imports System.Web
 Imports System.Data.OleDb
 ''' <summary>
 ''' Thin pass-through to dCurrencyRateParameter. Each call builds a new data object and releases it
-''' in Finally. Any error is rethrown through VSTLError, tagged with gModuleName.
+''' in Finally. Any error is rethrown through LANVOVEXError, tagged with gModuleName.
 ''' </summary>
 Public Class bCurrencyRateParameter
     Inherits BusinessCommon
@@ -21,7 +21,7 @@ Public Class bCurrencyRateParameter
             lCurrencyRateData = New dCurrencyRateParameter
             Return lCurrencyRateData.GetCurrencyRate(pTrnDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             lCurrencyRateData = Nothing
         End Try
@@ -39,7 +39,7 @@ Public Class bCurrencyRateParameter
             lCurrencyRateData = New dCurrencyRateParameter
             Return lCurrencyRateData.UpdateCurrencyRate(pData, pErrorMessage, Terminalid, BranchCode, OprUserId, OprRunDate, AuthoInd)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             lCurrencyRateData = Nothing
         End Try
@@ -50,7 +50,7 @@ Public Class bCurrencyRateParameter
             lCurrencyRateData = New dCurrencyRateParameter
             Return lCurrencyRateData.ValidateRate(pCurrencyCode, pRate)
         Catch ex As Exception
-            Throw VSTLError(ex, "ValidateRate", gModuleName)
+            Throw LANVOVEXError(ex, "ValidateRate", gModuleName)
         Finally
             lCurrencyRateData = Nothing
         End Try

@@ -179,7 +179,7 @@ Public Class bCurrencyRatePatternMapping
                 _AuthoTerminalId = IIf(IsNumeric(.Rows(0).Item("AuthTerminalId")) = False, 0, .Rows(0).Item("AuthTerminalId"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -204,7 +204,7 @@ Public Class bCurrencyRatePatternMapping
             dr.Item("SupRunDate") = IIf(IsDate(_SupRunDate) = False, DBNull.Value, _SupRunDate)
             dr.Item("AuthTerminalId") = IIf(_AuthoTerminalId = 0, DBNull.Value, _AuthoTerminalId)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -220,7 +220,7 @@ Public Class bCurrencyRatePatternMapping
             If UpdateMode = EnumClass.DataUpdateEnum.Create Then
                 dr = dtMain.NewRow
             Else
-                ' If no row is loaded, this throws, and the error comes back wrapped by VSTLError.
+                ' If no row is loaded, this throws, and the error comes back wrapped by LANVOVEXError.
                 dr = dtMain.Rows(0)
             End If
             FillRs(dr)
@@ -231,7 +231,7 @@ Public Class bCurrencyRatePatternMapping
             lResult = lCurrencyData.InsertUpdateRecord(dtMain)
             Return lResult
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             lCurrencyData = Nothing
         End Try
@@ -258,7 +258,7 @@ Public Class bCurrencyRatePatternMapping
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             lCurrencyData = Nothing
         End Try
@@ -269,7 +269,7 @@ Public Class bCurrencyRatePatternMapping
             lCurrencyData = New dCurrencyRatePatternMapping
             Return lCurrencyData.GetPatternData()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPatternData", gModuleName)
+            Throw LANVOVEXError(ex, "GetPatternData", gModuleName)
         Finally
             lCurrencyData = Nothing
         End Try
@@ -280,7 +280,7 @@ Public Class bCurrencyRatePatternMapping
             lCurrencyData = New dCurrencyRatePatternMapping
             Return lCurrencyData.GetCashierData(pBranchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCashierData", gModuleName)
+            Throw LANVOVEXError(ex, "GetCashierData", gModuleName)
         Finally
             lCurrencyData = Nothing
         End Try

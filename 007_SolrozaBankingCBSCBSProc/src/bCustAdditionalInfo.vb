@@ -11,7 +11,7 @@ Imports Functions.CheckDatas
 Public Class bCustAdditionalInfo
     Inherits BusinessCommon
     ''' <summary>
-    ''' Passed to VSTLError so that errors raised in this class are tagged with its name.
+    ''' Passed to LANVOVEXError so that errors raised in this class are tagged with its name.
     ''' </summary>
     Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bCustAdditionalInfo"
 
@@ -291,7 +291,7 @@ Public Class bCustAdditionalInfo
     ''' <summary>
     ''' Copies row 0 of rsMain into the fields. Null text columns become "" and null numeric or flag
     ''' columns become 0. The table must have at least one row and every column named here;
-    ''' otherwise the error is rethrown through VSTLError. The callers run this only after a row
+    ''' otherwise the error is rethrown through LANVOVEXError. The callers run this only after a row
     ''' count check or a successful save.
     ''' </summary>
     Private Sub FillProperties()
@@ -328,7 +328,7 @@ Public Class bCustAdditionalInfo
             mvarContactMobileno = IIf(IsDBNull(lrsMain.Rows(0)("ContactMobileno")), "", lrsMain.Rows(0)("ContactMobileno"))
             lrsMain = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -370,7 +370,7 @@ Public Class bCustAdditionalInfo
             lrsMain.Rows(0)("ContactMobileno") = mvarContactMobileno
             lrsMain = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -395,7 +395,7 @@ Public Class bCustAdditionalInfo
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             lobjCustAdditonalInfo = Nothing
         End Try
@@ -441,7 +441,7 @@ Public Class bCustAdditionalInfo
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             lobjCustAdditonalInfo = Nothing
         End Try
@@ -618,7 +618,7 @@ Public Class bCustAdditionalInfo
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         Finally
             lobjRunningNumbers = Nothing
             lobjChangeHistory = Nothing
@@ -675,7 +675,7 @@ Public Class bCustAdditionalInfo
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "ReverseCustAdditionalInfo", gModuleName)
+            Throw LANVOVEXError(ex, "ReverseCustAdditionalInfo", gModuleName)
         Finally
             lobjCustAdditonalInfo = Nothing
         End Try

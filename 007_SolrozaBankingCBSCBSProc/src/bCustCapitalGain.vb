@@ -165,7 +165,7 @@ Public Class bCustCapitalGain
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             sqlData = Nothing
         End Try
@@ -188,7 +188,7 @@ Public Class bCustCapitalGain
             Call FillRs()
             InsertUpdateRecord = sqlData.InsertUpdateRecord(rsMain)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 

@@ -121,7 +121,7 @@ Public Class bCustCellDetails
                 Status = IIf(IsDBNull(.Rows(0).Item("Status")), 0, .Rows(0).Item("Status"))
             End With
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(Ex, "GetRecord", gModuleName)
         End Try
     End Sub
 
@@ -140,7 +140,7 @@ Public Class bCustCellDetails
                 End If
             End With
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(Ex, "GetRecord", gModuleName)
         End Try
     End Sub
 
@@ -157,7 +157,7 @@ Public Class bCustCellDetails
             End If
             sqlData = Nothing
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(Ex, "GetRecord", gModuleName)
         End Try
 
     End Function
@@ -195,7 +195,7 @@ Public Class bCustCellDetails
                 End If
                 sqlData = Nothing
             Catch Ex As Exception
-                Throw VSTLError(Ex, "InsertUpdateRecord", gModuleName)
+                Throw LANVOVEXError(Ex, "InsertUpdateRecord", gModuleName)
             End Try
         Finally
 
@@ -209,13 +209,13 @@ Public Class bCustCellDetails
             GetList = sqlData.GetList(CustNo)
             sqlData = Nothing
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetList", gModuleName)
+            Throw LANVOVEXError(Ex, "GetList", gModuleName)
         End Try
     End Function
 
     ''' <summary>
     ''' CellNo must convert with CDbl. A value that is not numeric throws, and the error is rethrown
-    ''' through VSTLError. The function returns False only when there is no stored number and the
+    ''' through LANVOVEXError. The function returns False only when there is no stored number and the
     ''' new one is zero.
     ''' </summary>
     Protected Function RecordChanges() As Boolean
@@ -283,7 +283,7 @@ Public Class bCustCellDetails
             End If
             RecordChanges = True
         Catch Ex As Exception
-            Throw VSTLError(Ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(Ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -291,7 +291,7 @@ Public Class bCustCellDetails
         Try
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "ReverseRemarksDetails", gModuleName)
+            Throw LANVOVEXError(ex, "ReverseRemarksDetails", gModuleName)
         End Try
     End Function
 End Class

@@ -157,7 +157,7 @@ Partial Public Class bCustDirRelation
 
     ''' <summary>
     ''' Copies Rows(0) into the properties. Null columns become 0, and the two dates go through
-    ''' GetDateForDB. With no row it throws, and the error is wrapped by VSTLError.
+    ''' GetDateForDB. With no row it throws, and the error is wrapped by LANVOVEXError.
     ''' </summary>
     Private Sub FillProperties()
         '' Can replace this code for selective properties
@@ -178,7 +178,7 @@ Partial Public Class bCustDirRelation
                 delDate = GetDateForDB(.Rows(0).Item("delDate"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -203,7 +203,7 @@ Partial Public Class bCustDirRelation
                 .Rows(0).Item("delDate") = GetDateForDB(delDate)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     Public Function GetList(ByVal mBranchcode As Integer) As DataTable
@@ -217,7 +217,7 @@ Partial Public Class bCustDirRelation
 
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             dt = Nothing
             daCustDirRelation = Nothing
@@ -232,7 +232,7 @@ Partial Public Class bCustDirRelation
 
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByCustNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetListByCustNo", gModuleName)
         Finally
             dt = Nothing
             daCustDirRelation = Nothing
@@ -257,7 +257,7 @@ Partial Public Class bCustDirRelation
             End If
             daCustDirRelation = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -290,7 +290,7 @@ Partial Public Class bCustDirRelation
             daCustDirRelation.UpdateCustomerDirectorStatus(CustNo)
             daCustDirRelation = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 

@@ -261,7 +261,7 @@ Partial Public Class bCustInsolventHistory
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -294,7 +294,7 @@ Partial Public Class bCustInsolventHistory
                 .Rows(0)("MarkInd") = MarkInd
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
 
     End Sub
@@ -317,7 +317,7 @@ Partial Public Class bCustInsolventHistory
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             dCustLedger = Nothing
         End Try
@@ -367,7 +367,7 @@ Partial Public Class bCustInsolventHistory
 
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             dCustLedger = Nothing
         End Try
@@ -384,7 +384,7 @@ Partial Public Class bCustInsolventHistory
                 GetRecordForAuthorityByCustNo = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForAuthorityByCustNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordForAuthorityByCustNo", gModuleName)
         Finally
             dCustLedger = Nothing
         End Try
@@ -400,7 +400,7 @@ Partial Public Class bCustInsolventHistory
             dCustLedger = New dCustomerInsolventHistory
             GetListForInsolventEntryAuthorisation = dCustLedger.GetListForInsolventEntryAuthorisation(lngBranchId, intMark, pSpr)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForInsolventEntryAuthorisation", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForInsolventEntryAuthorisation", gModuleName)
         Finally
             dCustLedger = Nothing
         End Try
@@ -413,7 +413,7 @@ Partial Public Class bCustInsolventHistory
             GetAuthorityToOperateListForAutho = dCustLedger.GetAuthorityToOperateListForAutho(lngBranchId)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAuthorityToOperateListForAutho", gModuleName)
+            Throw LANVOVEXError(ex, "GetAuthorityToOperateListForAutho", gModuleName)
         Finally
             dCustLedger = Nothing
         End Try
@@ -494,7 +494,7 @@ Partial Public Class bCustInsolventHistory
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PassRejectForEntry", gModuleName)
+            Throw LANVOVEXError(ex, "PassRejectForEntry", gModuleName)
         End Try
 
     End Function
@@ -533,7 +533,7 @@ Partial Public Class bCustInsolventHistory
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PassRejectForAuthority", gModuleName)
+            Throw LANVOVEXError(ex, "PassRejectForAuthority", gModuleName)
         End Try
 
     End Function
@@ -558,7 +558,7 @@ Partial Public Class bCustInsolventHistory
                 UpdateCustomer = bCustomer.MarkUnMarkInsolvent(CustNo, 2)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateCustomer", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateCustomer", gModuleName)
         Finally
             bCustomer = Nothing
         End Try

@@ -169,7 +169,7 @@ Public Class bCustNetBankLimits
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -200,7 +200,7 @@ Public Class bCustNetBankLimits
             l_rsTemp.Rows(0)("MobYearlyAmountLimit") = MobYearlyAmountLimit
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs()", g_modName)
+            Throw LANVOVEXError(ex, "FillRs()", g_modName)
         End Try
 
     End Sub
@@ -222,7 +222,7 @@ Public Class bCustNetBankLimits
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -279,7 +279,7 @@ Public Class bCustNetBankLimits
 
             Return l_bRetVal
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -288,7 +288,7 @@ Public Class bCustNetBankLimits
             Dim l_sqlPro As New dCustNetBankLimits
             Return l_sqlPro.GetList
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList()", g_modName)
+            Throw LANVOVEXError(ex, "GetList()", g_modName)
         End Try
     End Function
 
@@ -302,7 +302,7 @@ Public Class bCustNetBankLimits
             Return l_iVal
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextBaseType", g_modName)
+            Throw LANVOVEXError(ex, "GetNextBaseType", g_modName)
         End Try
 
     End Function
@@ -396,7 +396,7 @@ Public Class bCustNetBankLimits
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", g_modName)
+            Throw LANVOVEXError(ex, "RecordChanges", g_modName)
         End Try
     End Sub
 

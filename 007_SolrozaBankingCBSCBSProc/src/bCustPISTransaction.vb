@@ -265,7 +265,7 @@ Public Class bCustPISTransaction
             FillProperties(rsMain.Rows(0))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
 
     End Sub
@@ -353,7 +353,7 @@ Public Class bCustPISTransaction
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -364,7 +364,7 @@ Public Class bCustPISTransaction
             FillRs(rsMain.Rows(0))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
 
     End Sub
@@ -442,7 +442,7 @@ Public Class bCustPISTransaction
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
 
     End Sub
@@ -475,7 +475,7 @@ Public Class bCustPISTransaction
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             mocPISTransaction = Nothing
         End Try
@@ -494,7 +494,7 @@ Public Class bCustPISTransaction
             FillProperties()
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             mocPISTransaction = Nothing
         End Try
@@ -525,7 +525,7 @@ Public Class bCustPISTransaction
             Return mocPISTransaction.InsertUpdateRecord(rsMain)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             mocPISTransaction = Nothing
         End Try
@@ -556,7 +556,7 @@ Public Class bCustPISTransaction
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         End Try
 
     End Function
@@ -589,7 +589,7 @@ Public Class bCustPISTransaction
             Reject = InsertUpdateRecord(DataUpdateEnum.dupEdit)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Reject", gModuleName)
+            Throw LANVOVEXError(ex, "Reject", gModuleName)
         End Try
 
     End Function
@@ -632,7 +632,7 @@ Public Class bCustPISTransaction
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Pass", gModuleName)
+            Throw LANVOVEXError(ex, "Pass", gModuleName)
         End Try
 
     End Function
@@ -659,7 +659,7 @@ Public Class bCustPISTransaction
 
             Return mocScriptBalMst.InsertUpdateRecord(DataUpdateEnum.dupAdd)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateCustScriptBalForPurchase", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateCustScriptBalForPurchase", gModuleName)
         Finally
             mocScriptBalMst = Nothing
         End Try
@@ -739,7 +739,7 @@ Public Class bCustPISTransaction
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateCustScriptBalForSell", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateCustScriptBalForSell", gModuleName)
         Finally
             mocScriptBalMst = Nothing
             mocCustCapitalGain = Nothing
@@ -757,7 +757,7 @@ Public Class bCustPISTransaction
                 GetUnAuthorisedList = (New dCustPISTransaction).GetUnAuthorisedList(BranchID, CDate(TrnDate))
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedList", gModuleName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedList", gModuleName)
         End Try
 
     End Function
@@ -784,7 +784,7 @@ Public Class bCustPISTransaction
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillOtherProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillOtherProperties", gModuleName)
         End Try
     End Function
 

@@ -135,7 +135,7 @@ Partial Public Class bCustScriptBalanceMst
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             ObjData = Nothing
         End Try
@@ -164,7 +164,7 @@ Partial Public Class bCustScriptBalanceMst
             InsertUpdateRecord = ObjData.InsertUpdateRecord(rsMain)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             ObjData = Nothing
         End Try
@@ -178,7 +178,7 @@ Partial Public Class bCustScriptBalanceMst
         Try
             Return (New dCustScriptBalanceMst).GetBalanceForScript(CustomerCode, ScriptCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBalanceForScript", gModuleName)
+            Throw LANVOVEXError(ex, "GetBalanceForScript", gModuleName)
         End Try
     End Function
 
@@ -186,7 +186,7 @@ Partial Public Class bCustScriptBalanceMst
         Try
             Return (New dCustScriptBalanceMst).GetShadowSellBalanceForScript(CustomerCode, ScriptCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetShadowSellBalanceForScript", gModuleName)
+            Throw LANVOVEXError(ex, "GetShadowSellBalanceForScript", gModuleName)
         End Try
     End Function
 

@@ -214,7 +214,7 @@ Public Class bCustSignHistory
                 SignText = IIf(IsDBNull(.Rows(0)("SignText")), "", .Rows(0)("SignText"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, conRoutine, g_modName)
+            Throw LANVOVEXError(ex, conRoutine, g_modName)
         Finally
 
         End Try
@@ -252,7 +252,7 @@ Public Class bCustSignHistory
                 .Rows(0)("SignText") = IIf(IsDBNull(SignText), "", SignText)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, conRoutine, g_modName)
+            Throw LANVOVEXError(ex, conRoutine, g_modName)
         End Try
     End Sub
     ''' <summary>
@@ -276,7 +276,7 @@ Public Class bCustSignHistory
             cData = Nothing
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, conRoutine, g_modName)
+            Throw LANVOVEXError(ex, conRoutine, g_modName)
         End Try
     End Function
 
@@ -321,7 +321,7 @@ Public Class bCustSignHistory
             End If
             Return myRet
         Catch ex As Exception
-            Throw VSTLError(ex, conRoutine, g_modName)
+            Throw LANVOVEXError(ex, conRoutine, g_modName)
         Finally
             mData = Nothing
         End Try
@@ -365,7 +365,7 @@ Public Class bCustSignHistory
                 i = i + conChunkSize
             Loop
         Catch ex As Exception
-            Throw VSTLError(ex, conRoutine, g_modName)
+            Throw LANVOVEXError(ex, conRoutine, g_modName)
         End Try
     End Sub
 
@@ -392,7 +392,7 @@ Public Class bCustSignHistory
                 i = i + conChunkSize
             Loop
         Catch ex As Exception
-            Throw VSTLError(ex, conRoutine, g_modName)
+            Throw LANVOVEXError(ex, conRoutine, g_modName)
         End Try
     End Sub
     ''' <summary>
@@ -511,7 +511,7 @@ Public Class bCustSignHistory
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, conRoutine, g_modName)
+            Throw LANVOVEXError(ex, conRoutine, g_modName)
         Finally
             ' The tables are cleared and released on every exit path, including the early returns
             ' above.
@@ -564,7 +564,7 @@ Public Class bCustSignHistory
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, conRoutine, g_modName)
+            Throw LANVOVEXError(ex, conRoutine, g_modName)
         Finally
             If tempRs IsNot Nothing Then
                 tempRs.Rows.Clear()
@@ -586,7 +586,7 @@ Public Class bCustSignHistory
             pRet = cData.CheckUnAuthoEntryExists(pCustNo)
             Return pRet
         Catch ex As Exception
-            Throw VSTLError(ex, conRoutine, g_modName)
+            Throw LANVOVEXError(ex, conRoutine, g_modName)
         End Try
     End Function
 
@@ -608,7 +608,7 @@ Public Class bCustSignHistory
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, conRoutine, g_modName)
+            Throw LANVOVEXError(ex, conRoutine, g_modName)
         Finally
             mData = Nothing
             cData = Nothing
@@ -624,7 +624,7 @@ Public Class bCustSignHistory
             Dim mData As New dCustSignHistory
             Return mData.GetUnAuthoList(pBranchCode, pSpr)
         Catch ex As Exception
-            Throw VSTLError(ex, conRoutine, g_modName)
+            Throw LANVOVEXError(ex, conRoutine, g_modName)
         End Try
     End Function
 End Class

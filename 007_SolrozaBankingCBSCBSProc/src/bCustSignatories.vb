@@ -137,7 +137,7 @@ Partial Public Class bCustSignatories
             Me.ExpiryDate = dr("ExpiryDate")
             Me.Status = VB.IIf(IsDBNull(dr("Status")), 0, dr("Status"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -161,7 +161,7 @@ Partial Public Class bCustSignatories
             dr("ExpiryDate") = Me.FormatDateForDB(Me.ExpiryDate)
             dr("Status") = Me.Status
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -177,7 +177,7 @@ Partial Public Class bCustSignatories
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -212,7 +212,7 @@ Partial Public Class bCustSignatories
             End If
             InsertUpdateRecord = pRetVal
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -228,7 +228,7 @@ Partial Public Class bCustSignatories
             End If
             GetList = (New dCustSignatories).GetList(CustNumber, CShort(SerialNumber))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 
@@ -245,7 +245,7 @@ Partial Public Class bCustSignatories
             ObjtCustSignatories = New dCustSignatories
             RemoveContents = ObjtCustSignatories.RemoveContents(CustNumber, CShort(SerialNumber))
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveContents", gModuleName)
+            Throw LANVOVEXError(ex, "RemoveContents", gModuleName)
         Finally
             ObjtCustSignatories = Nothing
         End Try
@@ -255,7 +255,7 @@ Partial Public Class bCustSignatories
         Try
             DeleteRecord = (New dCustSignatories).DeleteRecord(pBranchCode, CustNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteRecord", gModuleName)
+            Throw LANVOVEXError(ex, "DeleteRecord", gModuleName)
         End Try
     End Function
 
@@ -263,7 +263,7 @@ Partial Public Class bCustSignatories
         Try
             AuthorisedRecord = (New dCustSignatories).AuthorisedRecord(CustNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "AuthorisedRecord", gModuleName)
+            Throw LANVOVEXError(ex, "AuthorisedRecord", gModuleName)
         End Try
     End Function
 
@@ -271,7 +271,7 @@ Partial Public Class bCustSignatories
         Try
             RejectRecord = (New dCustSignatories).RejectRecord(CustNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "RejectRecord", gModuleName)
+            Throw LANVOVEXError(ex, "RejectRecord", gModuleName)
         End Try
     End Function
 
@@ -279,7 +279,7 @@ Partial Public Class bCustSignatories
         Try
             CheckRemaingAuth = (New dCustSignatories).CheckRemaingAuth(CustNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "RejectRecord", gModuleName)
+            Throw LANVOVEXError(ex, "RejectRecord", gModuleName)
         End Try
     End Function
 
@@ -287,7 +287,7 @@ Partial Public Class bCustSignatories
         Try
             GetCustoemrTypeFromAcNo = (New dCustSignatories).GetCustoemrTypeFromAcNo(AcNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "RejectRecord", gModuleName)
+            Throw LANVOVEXError(ex, "RejectRecord", gModuleName)
         End Try
     End Function
 
@@ -295,7 +295,7 @@ Partial Public Class bCustSignatories
         Try
             GetCustoemrSignatoriesFromAcNo = (New dCustSignatories).GetCustoemrSignatoriesFromAcNo(AcNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "RejectRecord", gModuleName)
+            Throw LANVOVEXError(ex, "RejectRecord", gModuleName)
         End Try
     End Function
 End Class

@@ -36,7 +36,7 @@ Public Class bCustTemplateMst
                 TemplateName = IIf(IsDBNull(.Rows(0).Item("TemplateName")), "", .Rows(0).Item("TemplateName"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -47,7 +47,7 @@ Public Class bCustTemplateMst
                 .Rows(0).Item("TemplateName") = IIf(TemplateName = "", System.DBNull.Value, TemplateName)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -59,7 +59,7 @@ Public Class bCustTemplateMst
             dt1 = dao.GetList()
             Return dt1
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             dt1 = Nothing
             dao = Nothing
@@ -85,7 +85,7 @@ Public Class bCustTemplateMst
 
             dao = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -118,7 +118,7 @@ Public Class bCustTemplateMst
             FillProperties() 'for activating iuInsert & iuUpdate mode!
             dao = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 

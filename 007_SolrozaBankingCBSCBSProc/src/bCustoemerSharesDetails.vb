@@ -14,7 +14,7 @@ Public Class bCustoemerSharesDetails
 	Inherits BusinessCommon
 
 	''' <summary>
-	''' Module name passed to VSTLError so a wrapped exception shows where it was raised.
+	''' Module name passed to LANVOVEXError so a wrapped exception shows where it was raised.
 	''' </summary>
 	Private Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bCustoemerSharesDetails"
 
@@ -195,7 +195,7 @@ Public Class bCustoemerSharesDetails
                 Status = IIf(IsDBNull(.Rows(0).Item("Status")), 0, .Rows(0).Item("Status"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
     Private Sub FillRs()
@@ -221,7 +221,7 @@ Public Class bCustoemerSharesDetails
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
     Public Function GetRecord(ByVal dblAcNo As Double, ByVal intLimitNo As Short, ByVal strScriptCd As String, Optional ByVal dt As DataTable = Nothing) As Boolean
@@ -245,7 +245,7 @@ Public Class bCustoemerSharesDetails
             objMain = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
 
     End Function
@@ -296,7 +296,7 @@ Public Class bCustoemerSharesDetails
 
 		Catch ex As Exception
 
-			Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+			Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
 
 		End Try
 
@@ -320,7 +320,7 @@ Public Class bCustoemerSharesDetails
             objBusinessScriptCode = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "getScriptName", g_modName)
+            Throw LANVOVEXError(ex, "getScriptName", g_modName)
 
         End Try
     End Function
@@ -376,7 +376,7 @@ Public Class bCustoemerSharesDetails
             ObjAccount = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidShareMain", g_modName)
+            Throw LANVOVEXError(ex, "IsValidShareMain", g_modName)
 
         End Try
     End Function
@@ -451,7 +451,7 @@ Public Class bCustoemerSharesDetails
             objData = Nothing
             dtMain = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcListForDPCalculation", g_modName)
+            Throw LANVOVEXError(ex, "GetAcListForDPCalculation", g_modName)
         End Try
     End Function
 
@@ -530,7 +530,7 @@ Public Class bCustoemerSharesDetails
             dtMain = Nothing
             dtLimtMaster = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateDPToPartyAc", g_modName)
+            Throw LANVOVEXError(ex, "UpdateDPToPartyAc", g_modName)
         End Try
     End Function
 #End Region

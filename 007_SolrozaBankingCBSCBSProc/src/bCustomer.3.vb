@@ -108,7 +108,7 @@ Partial Public Class bCustomer : Inherits BusinessCommon : Implements IDisposabl
 
                             ' A null instalment count is taken as 0. A count above the Short
                             ' range raises an overflow, which reaches the caller through
-                            ' VSTLError.
+                            ' LANVOVEXError.
                             If IsDBNull(loanDetails.Rows(0).Item("DueInstalment")) Then
                                 vInst = 0
                             Else
@@ -350,7 +350,7 @@ ExisTLoan2:
         Catch ex As Exception
             ' Any failure is wrapped with the method and module name. Tables already assigned
             ' for earlier groups stay assigned for the caller.
-            Throw VSTLError(ex, "GetMembersLiabilityDtls", gModuleName)
+            Throw LANVOVEXError(ex, "GetMembersLiabilityDtls", gModuleName)
         Finally
             dt = Nothing
             dCustomer = Nothing

@@ -11,7 +11,7 @@ Imports Solroza.Banking.CBS.CBSData
 Public Class bCustomerCardLostDetails
     Inherits BusinessCommon
     ''' <summary>
-    ''' Passed to VSTLError so a wrapped error names this class.
+    ''' Passed to LANVOVEXError so a wrapped error names this class.
     ''' </summary>
     Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bCustomerCardLostDetails"
 
@@ -397,7 +397,7 @@ Public Class bCustomerCardLostDetails
         Catch ex As Exception
             ' Errors are rethrown wrapped with the method and module name; none are swallowed
             ' here.
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
 
     End Function
@@ -416,7 +416,7 @@ Public Class bCustomerCardLostDetails
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByCardNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByCardNo", gModuleName)
         End Try
 
     End Function
@@ -444,7 +444,7 @@ Public Class bCustomerCardLostDetails
             FillRs()
             Return cn.InsertUpdateRecord(rsMain)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             ' Only drops the reference; nothing is disposed here.
             cn = Nothing
@@ -459,7 +459,7 @@ Public Class bCustomerCardLostDetails
             ' rows.
             Return cn.GetListByCustomerId(pCustNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByCustomerId", gModuleName)
+            Throw LANVOVEXError(ex, "GetListByCustomerId", gModuleName)
         Finally
             cn = Nothing
         End Try
@@ -473,7 +473,7 @@ Public Class bCustomerCardLostDetails
             ' unchanged from the data layer.
             Return cn.GetListForAuthorisation(pBranchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthorisation", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForAuthorisation", gModuleName)
         Finally
             cn = Nothing
         End Try

@@ -57,7 +57,7 @@ Public Class bCustomerCardMaster
                 Me.Status = IIf(IsDBNull(.Rows(0).Item("Status")), 0, .Rows(0).Item("Status"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -88,7 +88,7 @@ Public Class bCustomerCardMaster
                 .Rows(0).Item("Status") = Me.Status
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -105,7 +105,7 @@ Public Class bCustomerCardMaster
                 blnRecordFound = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             objCustomerCardMaster = Nothing
         End Try
@@ -147,7 +147,7 @@ Public Class bCustomerCardMaster
 
             Return blnSucceed
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             objCustomerCardMaster = Nothing
         End Try
@@ -162,7 +162,7 @@ Public Class bCustomerCardMaster
             objCustomerCardMaster = New dCustomerCardMaster
             Return objCustomerCardMaster.GetListForAuthorisation(lgBranchId, pSpr)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthorisation", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForAuthorisation", gModuleName)
         Finally
             objCustomerCardMaster = Nothing
         End Try
@@ -187,7 +187,7 @@ Public Class bCustomerCardMaster
                 Return blnSucceed
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "PassReject", gModuleName)
+            Throw LANVOVEXError(ex, "PassReject", gModuleName)
         End Try
     End Function
 
@@ -241,7 +241,7 @@ Public Class bCustomerCardMaster
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         Finally
             objCustomerCardMaster = Nothing
         End Try

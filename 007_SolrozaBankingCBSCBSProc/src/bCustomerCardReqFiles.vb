@@ -182,7 +182,7 @@ Partial Public Class bCustomerCardReqFiles
         Catch ex As Exception
             ' Every failure is rethrown wrapped with the method name and gModuleName, so
             ' callers get one error shape from this class.
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -207,7 +207,7 @@ Partial Public Class bCustomerCardReqFiles
                 .Rows(0).Item("SequenceNo") = mvarSequenceNo
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -230,7 +230,7 @@ Partial Public Class bCustomerCardReqFiles
             mData = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -265,7 +265,7 @@ Partial Public Class bCustomerCardReqFiles
             Me.SequenceNo = rsMain.Rows(0).Item("SequenceNo")
             Me.CreatedFileName = rsMain.Rows(0).Item("CreatedFileName")
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             mCls = Nothing
         End Try
@@ -283,7 +283,7 @@ Partial Public Class bCustomerCardReqFiles
             Return (mdata.GetCustomerCardDetail(pAcNo, mCardnumber, mbranchcode))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLimitdetailsList", gModuleName)
+            Throw LANVOVEXError(ex, "GetLimitdetailsList", gModuleName)
         Finally
             mdata = Nothing
         End Try

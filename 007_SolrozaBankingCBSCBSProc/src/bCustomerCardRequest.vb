@@ -6,14 +6,14 @@ Imports Solroza.Banking.CBS.Enums
 
 ''' <summary>
 ''' One customer card request. The properties mirror the columns of a single request row, and every
-''' database call goes through dCustomerCardRequest. Each method rethrows failures through VSTLError
+''' database call goes through dCustomerCardRequest. Each method rethrows failures through LANVOVEXError
 ''' with its own name.
 ''' </summary>
 Public Class bCustomerCardRequest
 	Inherits BusinessCommon
 
     ''' <summary>
-    ''' Passed to VSTLError by every method so that rethrown errors name this class.
+    ''' Passed to LANVOVEXError by every method so that rethrown errors name this class.
     ''' </summary>
     Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bCustomerCardRequest"
 
@@ -849,7 +849,7 @@ Public Class bCustomerCardRequest
             End If
             obj = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -866,7 +866,7 @@ Public Class bCustomerCardRequest
             End If
             obj = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForCardStatusChange", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordForCardStatusChange", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -883,13 +883,13 @@ Public Class bCustomerCardRequest
             End If
             obj = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByResponseAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByResponseAuto", gModuleName)
         End Try
     End Function
     ''' <summary>
     ''' Saves this object's values through a one-row table and returns the data layer's result.
     ''' UpdateMode is ByRef but is never changed here. A failure anywhere, including in FillRs, is
-    ''' rethrown through VSTLError.
+    ''' rethrown through LANVOVEXError.
     ''' </summary>
     Public Function InsertUpdateRecord(ByRef UpdateMode As EnumClass.DataUpdateEnum) As Boolean
         Dim obj As dCustomerCardRequest
@@ -920,7 +920,7 @@ Public Class bCustomerCardRequest
             ' returned False.
             Auto_Renamed = rsMain.Rows(0).Item("Auto")
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             obj = Nothing
         End Try
@@ -935,7 +935,7 @@ Public Class bCustomerCardRequest
             obj = New dCustomerCardRequest()
             GetListForAuthorisation = obj.GetListForAuthorisation(pBranchCode, blnForNewCard)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthorisation", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForAuthorisation", gModuleName)
         Finally
             obj = Nothing
         End Try
@@ -959,7 +959,7 @@ Public Class bCustomerCardRequest
                                                 pFromReqNo, pToReqNo, _
                                                 pCardCategory, pFromBranch, pToBranch, pSwichType)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForFileGenerate", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForFileGenerate", gModuleName)
         Finally
             obj = Nothing
         End Try
@@ -983,7 +983,7 @@ Public Class bCustomerCardRequest
                                                 pFromReqNo, pToReqNo, pCardCategory, _
                                                 pFromBranch, pToBranch)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForStatusChangeFile", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForStatusChangeFile", gModuleName)
         Finally
             obj = Nothing
         End Try
@@ -996,7 +996,7 @@ Public Class bCustomerCardRequest
             obj = New dCustomerCardRequest()
             Return obj.GetTableFieldList()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTableFieldList", gModuleName)
+            Throw LANVOVEXError(ex, "GetTableFieldList", gModuleName)
         Finally
             obj = Nothing
         End Try
@@ -1008,7 +1008,7 @@ Public Class bCustomerCardRequest
             obj = New dCustomerCardRequest()
             Return obj.IsRequestPending(pCustNo, pAcNo, pCardNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "IsRequestPending", gModuleName)
+            Throw LANVOVEXError(ex, "IsRequestPending", gModuleName)
         Finally
             obj = Nothing
         End Try
@@ -1025,7 +1025,7 @@ Public Class bCustomerCardRequest
             obj = New dCustomerCardRequest()
             Return obj.IsStatusChangeRequestPending(pCardNumber, pRefCardProdStatus)
         Catch ex As Exception
-            Throw VSTLError(ex, "IsStatusChangeRequestPending", gModuleName)
+            Throw LANVOVEXError(ex, "IsStatusChangeRequestPending", gModuleName)
         Finally
             obj = Nothing
         End Try
@@ -1038,7 +1038,7 @@ Public Class bCustomerCardRequest
             obj = New dCustomerCardRequest()
             Return obj.GetExistingCardNumber(pCustNo, pAcNo, pCardNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetExistingCardNumber", gModuleName)
+            Throw LANVOVEXError(ex, "GetExistingCardNumber", gModuleName)
         Finally
             obj = Nothing
         End Try
@@ -1054,7 +1054,7 @@ Public Class bCustomerCardRequest
             obj = New dCustomerCardRequest()
             Return obj.IsParentApplicationExist(pParentAppId)
         Catch ex As Exception
-            Throw VSTLError(ex, "IsParentApplicationExist", gModuleName)
+            Throw LANVOVEXError(ex, "IsParentApplicationExist", gModuleName)
         Finally
             obj = Nothing
         End Try

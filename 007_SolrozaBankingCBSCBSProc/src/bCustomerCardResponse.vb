@@ -5,7 +5,7 @@ Imports Solroza.Banking.CBS.Enums
 ''' <summary>
 ''' Customer card response record with load, save and supervisor pass/reject. Validation failures
 ''' return False and set ErrorStr, with each message ending in "|". Exceptions are wrapped by
-''' VSTLError with the method and module name and rethrown.
+''' LANVOVEXError with the method and module name and rethrown.
 ''' </summary>
 Public Class bCustomerCardResponse
 	Inherits BusinessCommon
@@ -406,7 +406,7 @@ Public Class bCustomerCardResponse
 			objData = Nothing
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetRecord", gModuleName)
+			Throw LANVOVEXError(ex, "GetRecord", gModuleName)
 		End Try
 	End Function
 	
@@ -442,7 +442,7 @@ Public Class bCustomerCardResponse
             FillProperties()
             InsertUpdateRecord = blnSuccess
 		Catch ex As Exception
-			Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+			Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 		Finally
 			objData = Nothing
 		End Try
@@ -456,7 +456,7 @@ Public Class bCustomerCardResponse
             IsDuplicateCardNumber = objData.IsDuplicateCardNumber(pAcNo, pCardNo)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsDuplicateCardNumber", gModuleName)
+            Throw LANVOVEXError(ex, "IsDuplicateCardNumber", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -512,7 +512,7 @@ Public Class bCustomerCardResponse
                 If CardEvent = 100 Then
                     booIsNewCardIssue = False
                     ' CInt raises an OverflowException when IDNumber is outside the Integer range.
-                    ' VSTLError rethrows it, so it does not come back as False.
+                    ' LANVOVEXError rethrows it, so it does not come back as False.
                     If Not objCardReq.GetRecord(CInt(IDNumber)) Then
                         mvarErrorStr = "ID Number Not Found|"
                         PassReject = False
@@ -813,7 +813,7 @@ Public Class bCustomerCardResponse
 			
 			PassReject = True
 		Catch ex As Exception
-			Throw VSTLError(ex, "PassReject", gModuleName)
+			Throw LANVOVEXError(ex, "PassReject", gModuleName)
 		End Try
 		
 	End Function

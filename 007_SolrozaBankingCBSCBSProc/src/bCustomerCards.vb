@@ -16,7 +16,7 @@ Public Class bCustomerCards
 	Inherits BusinessCommon
 
 	''' <summary>
-	''' Every method passes this name to VSTLError with its own method name, so errors thrown from
+	''' Every method passes this name to LANVOVEXError with its own method name, so errors thrown from
 	''' here carry both.
 	''' </summary>
 	Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bCustomerCards"
@@ -676,7 +676,7 @@ Public Class bCustomerCards
         Catch ex As Exception
             ' Any failure, including in the pending-status check, is wrapped and rethrown rather
             ' than returned as False.
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             ' This only drops the local references, while rsMain keeps the loaded table.
             db = Nothing
@@ -714,7 +714,7 @@ Public Class bCustomerCards
             ' method's result.
             Return db.InsertUpdateRecord(rsMain)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             db = Nothing
         End Try
@@ -732,7 +732,7 @@ Public Class bCustomerCards
             Return db.UpdateStatusByCardNumber(pCardNo, pSpr, pAuthoNode, pStatus)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateStatusByCardNumber", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateStatusByCardNumber", gModuleName)
         Finally
             db = Nothing
         End Try
@@ -750,7 +750,7 @@ Public Class bCustomerCards
             Return db.GetCustomerCardDetailForEmailStatment(pAcNo)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCustomerCardDetailForEmailStatment", gModuleName)
+            Throw LANVOVEXError(ex, "GetCustomerCardDetailForEmailStatment", gModuleName)
         Finally
             db = Nothing
         End Try
@@ -770,7 +770,7 @@ Public Class bCustomerCards
             Return db.GetCustomerCardDetailForATM(pAcNo, pCardNumber)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCustomerCardDetailForATM", gModuleName)
+            Throw LANVOVEXError(ex, "GetCustomerCardDetailForATM", gModuleName)
         Finally
             db = Nothing
         End Try

@@ -129,7 +129,7 @@ Public Class bCustomerChangeHistory
             With rsMain
 
                 ' Rows(0) must exist; with an empty table this throws, and the error is rethrown
-                ' through VSTLError.
+                ' through LANVOVEXError.
                 AutoID = IIf(IsDBNull(.Rows(0)("Auto")), 0, .Rows(0)("Auto"))                   'Auto
                 BranchCode = IIf(IsDBNull(.Rows(0)("BranchCode")), 0, .Rows(0)("BranchCode"))                   'BranchCode
                 OldCustNo = IIf(IsDBNull(.Rows(0)("OldCustNo")), 0, .Rows(0)("OldCustNo"))                   'OldCustNo
@@ -142,7 +142,7 @@ Public Class bCustomerChangeHistory
                 Supervisor = IIf(IsDBNull(.Rows(0)("Supervisor")), 0, .Rows(0)("Supervisor"))                   'Supervisor
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -167,7 +167,7 @@ Public Class bCustomerChangeHistory
                 .Rows(0)("Supervisor") = IIf(Supervisor = Nothing, System.DBNull.Value, Supervisor)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -182,7 +182,7 @@ Public Class bCustomerChangeHistory
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
         End Try
     End Function
@@ -214,7 +214,7 @@ Public Class bCustomerChangeHistory
             End If
             Return blnSuccess
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
         End Try
     End Function
@@ -249,7 +249,7 @@ Public Class bCustomerChangeHistory
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "PassReject", gModuleName)
+            Throw LANVOVEXError(ex, "PassReject", gModuleName)
         End Try
     End Function
 
@@ -261,7 +261,7 @@ Public Class bCustomerChangeHistory
             '~~~ Retrieves data from Database ~~~
             GetListForAuthorisation = objRec.GetListForAuthorisation()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthorisation", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForAuthorisation", gModuleName)
         Finally
             objRec = Nothing
         End Try

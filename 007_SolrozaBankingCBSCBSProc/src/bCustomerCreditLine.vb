@@ -455,7 +455,7 @@ Public Class bCustomerCreditLine
                 Me.ShadowUsedAmt = IIf(IsDBNull(.Rows(0).Item("ShadowUsedAmt")), 0, .Rows(0).Item("ShadowUsedAmt"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -507,7 +507,7 @@ Public Class bCustomerCreditLine
                 .Rows(0).Item("ShadowUsedAmt") = ShadowUsedAmt
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -518,7 +518,7 @@ Public Class bCustomerCreditLine
             GetAvailableData = lobjDCust.GetAvailableData(CustNo, workingdate, Type)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAvailableData", gModuleName)
+            Throw LANVOVEXError(ex, "GetAvailableData", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -546,7 +546,7 @@ Public Class bCustomerCreditLine
 
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             lobjDCustCrLine = Nothing
             lobjBankCrLine = Nothing
@@ -608,7 +608,7 @@ Public Class bCustomerCreditLine
             If InsertUpdateRecord Then
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             ' rsMain is dropped whatever the outcome, so the next save or authorisation reads the
             ' row again.
@@ -622,7 +622,7 @@ Public Class bCustomerCreditLine
             lobjDCust = New dCustomerCreditLine
             GetListByCustNo = lobjDCust.GetListByCustNo(lngCustNo, "", "")
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByCustNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetListByCustNo", gModuleName)
         Finally
             lobjDCust = Nothing
         End Try
@@ -643,7 +643,7 @@ Public Class bCustomerCreditLine
             End If
             GetRecordForUpdate = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForUpdate", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordForUpdate", gModuleName)
         Finally
             lobjDCustCrLine = Nothing
         End Try
@@ -654,7 +654,7 @@ Public Class bCustomerCreditLine
             Dim lobjDCust As New dCustomerCreditLine
             GetUnAuthorisedList = lobjDCust.GetUnAuthorisedList(lngBranchId, pAuthoOpt, pSpr)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedList", gModuleName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedList", gModuleName)
         End Try
     End Function
 
@@ -1358,7 +1358,7 @@ Public Class bCustomerCreditLine
             IsValid = lblnRetval
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         Finally
             lobjBankCreditLine = Nothing
         End Try
@@ -1423,7 +1423,7 @@ Public Class bCustomerCreditLine
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "PassCrLine", gModuleName)
+            Throw LANVOVEXError(ex, "PassCrLine", gModuleName)
         Finally
             lrsDate = Nothing
             rsMain = Nothing
@@ -1495,7 +1495,7 @@ Public Class bCustomerCreditLine
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "RejectCrLine", gModuleName)
+            Throw LANVOVEXError(ex, "RejectCrLine", gModuleName)
         Finally
             objCust = Nothing
             lrsCust = Nothing
@@ -1546,7 +1546,7 @@ Public Class bCustomerCreditLine
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "FlashShareCapitalShortMsg", gModuleName)
+            Throw LANVOVEXError(ex, "FlashShareCapitalShortMsg", gModuleName)
         Finally
             lcolShareCapitalShortFall = Nothing
             pobjShareCapitalShortFall = Nothing
@@ -1568,7 +1568,7 @@ Public Class bCustomerCreditLine
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMaxAmtTobeAlloted", gModuleName)
+            Throw LANVOVEXError(ex, "GetMaxAmtTobeAlloted", gModuleName)
         Finally
             lobjBankCreditLine = Nothing
         End Try
@@ -1580,7 +1580,7 @@ Public Class bCustomerCreditLine
             lobjDCustCrLine = New dCustomerCreditLine
             GetListForCustomer = lobjDCustCrLine.GetListForCustomer(lngCustNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForCustomer", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForCustomer", gModuleName)
         Finally
             lobjDCustCrLine = Nothing
         End Try
@@ -1592,7 +1592,7 @@ Public Class bCustomerCreditLine
             lobjDCustCrLine = New dCustomerCreditLine
             GetListForCustomerAcWise = lobjDCustCrLine.GetListForCustomerAcWise(lngCustNo, intCrLineNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForCustomerAcWise", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForCustomerAcWise", gModuleName)
         Finally
             lobjDCustCrLine = Nothing
         End Try
@@ -1615,7 +1615,7 @@ Public Class bCustomerCreditLine
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateBankCreditLine", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateBankCreditLine", gModuleName)
         Finally
             lobjBankCrLine = Nothing
         End Try
@@ -1642,7 +1642,7 @@ Public Class bCustomerCreditLine
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidCustomer", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidCustomer", gModuleName)
         Finally
             lobjCustomer = Nothing
         End Try
@@ -1669,7 +1669,7 @@ Public Class bCustomerCreditLine
                 UpdateCustomerFundedCapital = lobjCustomer.InsertUpdateRecord(lrsDate)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateCustomerFundedCapital", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateCustomerFundedCapital", gModuleName)
         Finally
             lrsDate = Nothing
             lobjCustomer = Nothing
@@ -1693,7 +1693,7 @@ Public Class bCustomerCreditLine
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateBankNonFundingAmt", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateBankNonFundingAmt", gModuleName)
         Finally
             lobjBankCrLine = Nothing
         End Try
@@ -1718,7 +1718,7 @@ Public Class bCustomerCreditLine
                 UpdateCustomerNonFundedCapital = lobjCustomer.InsertUpdateRecord(lrsDate)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateCustomerNonFundedCapital", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateCustomerNonFundedCapital", gModuleName)
         Finally
             lrsDate = Nothing
             lobjCustomer = Nothing
@@ -1736,7 +1736,7 @@ Public Class bCustomerCreditLine
                 GetBanksAvailableNonFundAmt = lobjBankCreditLine.NonFundAmount - lobjBankCreditLine.UsedNonFundAmt
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBanksAvailableNonFundAmt", gModuleName)
+            Throw LANVOVEXError(ex, "GetBanksAvailableNonFundAmt", gModuleName)
         Finally
             lobjBankCreditLine = Nothing
         End Try
@@ -1758,7 +1758,7 @@ Public Class bCustomerCreditLine
 
             RsCustCrLineForReport = crpreport
         Catch ex As Exception
-            Throw VSTLError(ex, "RsCustCrLineForReport", gModuleName)
+            Throw LANVOVEXError(ex, "RsCustCrLineForReport", gModuleName)
         Finally
             lobjDCustCrLine = Nothing
         End Try
@@ -1770,7 +1770,7 @@ Public Class bCustomerCreditLine
             objDCustCreditLine = New dCustomerCreditLine
             GetPurposeListByCustCrLine = objDCustCreditLine.GetPurposeListByCustCrLine(lgCustNo, iCrLineNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPurposeListByCustCrLine", gModuleName)
+            Throw LANVOVEXError(ex, "GetPurposeListByCustCrLine", gModuleName)
         Finally
             objDCustCreditLine = Nothing
         End Try
@@ -1782,7 +1782,7 @@ Public Class bCustomerCreditLine
             objDCustCreditLine = New dCustomerCreditLine
             GetSchemeListByCustCrLine = objDCustCreditLine.GetSchemeListByCustCrLine(lgCustNo, iCrLineNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSchemeListByCustCrLine", gModuleName)
+            Throw LANVOVEXError(ex, "GetSchemeListByCustCrLine", gModuleName)
         End Try
     End Function
 
@@ -1792,7 +1792,7 @@ Public Class bCustomerCreditLine
             objDCustCreditLine = New dCustomerCreditLine
             GetIndustryListByCustCrLine = objDCustCreditLine.GetIndustryListByCustCrLine(lgCustNo, iCrLineNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetIndustryListByCustCrLine", gModuleName)
+            Throw LANVOVEXError(ex, "GetIndustryListByCustCrLine", gModuleName)
         Finally
             objDCustCreditLine = Nothing
         End Try
@@ -1823,7 +1823,7 @@ Public Class bCustomerCreditLine
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateBankCrLineForAutho", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateBankCrLineForAutho", gModuleName)
         Finally
             lobjBankCrLine = Nothing
         End Try
@@ -1835,7 +1835,7 @@ Public Class bCustomerCreditLine
             CheckCustCrLineExists = objCustCreditLine.CheckCustCrLineExists(pCustNo, pBankCrLine, pIsGuaranteeLine)
             objCustCreditLine = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckCustCrLineExists", gModuleName)
+            Throw LANVOVEXError(ex, "CheckCustCrLineExists", gModuleName)
         Finally
             objCustCreditLine = Nothing
         End Try

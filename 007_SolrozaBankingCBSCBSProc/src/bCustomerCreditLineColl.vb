@@ -24,7 +24,7 @@ Public Class bCustomerCreditLineColl
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Item", gModuleName)
+            Throw LANVOVEXError(ex, "Item", gModuleName)
         Finally
         End Try
     End Function
@@ -36,7 +36,7 @@ Public Class bCustomerCreditLineColl
             mcolCustCrColl.Remove(Index)
             Delete = True
         Catch ex As Exception
-            Throw VSTLError(ex, "Delete", gModuleName)
+            Throw LANVOVEXError(ex, "Delete", gModuleName)
         Finally
         End Try
     End Function
@@ -107,7 +107,7 @@ Public Class bCustomerCreditLineColl
             Add = True
             objCustCR = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "Add", gModuleName)
+            Throw LANVOVEXError(ex, "Add", gModuleName)
         Finally
 
         End Try
@@ -129,7 +129,7 @@ Public Class bCustomerCreditLineColl
                 Next
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveContents", gModuleName)
+            Throw LANVOVEXError(ex, "RemoveContents", gModuleName)
         End Try
     End Sub
 
@@ -165,7 +165,7 @@ Public Class bCustomerCreditLineColl
             InsertUpdateRecord = lStatus
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
         End Try
     End Function

@@ -250,7 +250,7 @@ Partial Public Class bCustomerDeathHistory : Inherits BusinessCommon
             r = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -293,7 +293,7 @@ Partial Public Class bCustomerDeathHistory : Inherits BusinessCommon
             r = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -315,7 +315,7 @@ Partial Public Class bCustomerDeathHistory : Inherits BusinessCommon
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
 
         Finally
             dbCustomerDeathHistory = Nothing
@@ -389,7 +389,7 @@ Partial Public Class bCustomerDeathHistory : Inherits BusinessCommon
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 
         Finally
             dbCustomerDeathHistory = Nothing
@@ -408,7 +408,7 @@ Partial Public Class bCustomerDeathHistory : Inherits BusinessCommon
             GetRecordForAuthorityByCustNo = dbCustomerDeathHistory.GetRecordForAuthorityByCustNo(lngBranchId, lngCustNo)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForAuthorityByCustNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordForAuthorityByCustNo", gModuleName)
 
         End Try
     End Function
@@ -422,7 +422,7 @@ Partial Public Class bCustomerDeathHistory : Inherits BusinessCommon
             GetListForDeathEntryAuthorisation = dbCustomerDeathHistory.GetListForDeathEntryAuthorisation(lngBranchId, intMarkInd, pSpr)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForDeathEntryAuthorisation", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForDeathEntryAuthorisation", gModuleName)
 
         End Try
     End Function
@@ -438,7 +438,7 @@ Partial Public Class bCustomerDeathHistory : Inherits BusinessCommon
             GetAuthorityToOperateListForAutho = dbCustomerDeathHistory.GetAuthorityToOperateListForAutho(lngBranchId)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAuthorityToOperateListForAutho", gModuleName)
+            Throw LANVOVEXError(ex, "GetAuthorityToOperateListForAutho", gModuleName)
         End Try
     End Function
 
@@ -542,7 +542,7 @@ Partial Public Class bCustomerDeathHistory : Inherits BusinessCommon
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PassRejectForEntry", gModuleName)
+            Throw LANVOVEXError(ex, "PassRejectForEntry", gModuleName)
 
         Finally
             rsCustomer = Nothing
@@ -608,7 +608,7 @@ Partial Public Class bCustomerDeathHistory : Inherits BusinessCommon
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PassRejectForAuthority", gModuleName)
+            Throw LANVOVEXError(ex, "PassRejectForAuthority", gModuleName)
 
         Finally
             rsCustomer = Nothing
@@ -637,7 +637,7 @@ Partial Public Class bCustomerDeathHistory : Inherits BusinessCommon
             Return UpdateCustomer
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateCustomer", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateCustomer", gModuleName)
         Finally
             cCustomer = Nothing
         End Try
@@ -652,7 +652,7 @@ Partial Public Class bCustomerDeathHistory : Inherits BusinessCommon
             GetListToMarkAuthorityToOperate = dbCustomerDeathHistory.GetListToMarkAuthorityToOperate(pBranchId)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToMarkAuthorityToOperate", gModuleName)
+            Throw LANVOVEXError(ex, "GetListToMarkAuthorityToOperate", gModuleName)
         End Try
     End Function
 
@@ -685,7 +685,7 @@ Partial Public Class bCustomerDeathHistory : Inherits BusinessCommon
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkEntryForAuthority", gModuleName)
+            Throw LANVOVEXError(ex, "MarkEntryForAuthority", gModuleName)
 
         Finally
             dbCustomerDeathHistory = Nothing
@@ -744,7 +744,7 @@ Partial Public Class bCustomerDeathHistory : Inherits BusinessCommon
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ReverseCustomerDeathHistory", gModuleName)
+            Throw LANVOVEXError(ex, "ReverseCustomerDeathHistory", gModuleName)
 
         Finally
             dbCustomerDeathHistory = Nothing

@@ -17,7 +17,7 @@ Partial Public Class bCustomerDefaultPara
             End If
             objDCDP = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -43,7 +43,7 @@ Partial Public Class bCustomerDefaultPara
             InsertUpdateRecord = objDCDP.InsertUpdateRecord(rsMain)
             objDCDP = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 

@@ -27,7 +27,7 @@ Partial Public Class bCustomerDefaultValues
             TH = Nothing
 
 		Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
 		End Try
 	End Function
 	
@@ -50,7 +50,7 @@ Partial Public Class bCustomerDefaultValues
             InsertUpdateRecord = TH.InsertUpdateRecord(rsMain)
 
 		Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 		Finally
 			TH = Nothing
 		End Try

@@ -262,10 +262,10 @@ Partial Public Class bCustomerDefaults
                 End With
             End If
         Catch excep As Exception
-            ' Any failure here is wrapped by VSTLError and rethrown, whether it is a missing row,
+            ' Any failure here is wrapped by LANVOVEXError and rethrown, whether it is a missing row,
             ' a bad cast or an overflow. The load is not atomic: members assigned before the
             ' failing line keep their new values, and later ones keep their old ones.
-            Throw VSTLError(excep, "FillProperties", gModuleName)
+            Throw LANVOVEXError(excep, "FillProperties", gModuleName)
         Finally
 
         End Try

@@ -47,7 +47,7 @@ Partial Public Class bCustomerDefaults
             ' with the method and module name and thrown again. The function therefore never
             ' reports a failure by returning False. False only ever means the lookup returned
             ' nothing.
-            Throw VSTLError(ex, "GetTypRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetTypRecord", gModuleName)
         End Try
 
     End Function

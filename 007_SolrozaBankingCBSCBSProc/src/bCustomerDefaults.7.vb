@@ -266,11 +266,11 @@ Partial Public Class bCustomerDefaults
                 End With
             End If
         Catch Ex As Exception
-            ' Any failure in this method reaches the caller through VSTLError with gModuleName,
+            ' Any failure in this method reaches the caller through LANVOVEXError with gModuleName,
             ' including a missing row or a value that cannot be converted. Settings assigned
             ' before the failing row keep their new values, so the settings are left partly
             ' loaded.
-            Throw VSTLError(Ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(Ex, "FillProperties", gModuleName)
         End Try
     End Sub
 End Class

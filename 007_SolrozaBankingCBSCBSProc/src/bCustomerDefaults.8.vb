@@ -31,7 +31,7 @@ Partial Public Class bCustomerDefaults
             cCustomerdefaults = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTypRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetTypRecord", gModuleName)
         End Try
     End Function
 End Class

@@ -1,9 +1,9 @@
 Imports Solroza.Banking.CBS.Enums.EnumClass
 Partial Public Class bCustomerDefaults
-    Inherits CBSProc.BusinessCommon
+    Inherits Solroza.Banking.CBS.CBSProc.BusinessCommon
 
     ''' <summary>
-    ''' Every method passes this to VSTLError so wrapped errors name this class; keep it in step
+    ''' Every method passes this to LANVOVEXError so wrapped errors name this class; keep it in step
     ''' with the namespace and class name if either is renamed.
     ''' </summary>
     Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bCustomerDefaults"
@@ -128,14 +128,14 @@ Partial Public Class bCustomerDefaults
             ' the next save.
             dRow = Nothing
         Catch exc As Exception
-            Throw VSTLError(exc, "FillProperties", gModuleName)
+            Throw LANVOVEXError(exc, "FillProperties", gModuleName)
         End Try
     End Sub
 
     ''' <summary>
     ''' Copies the six setting properties into the first row of rsMain, the reverse of
     ''' FillProperties. rsMain must hold at least one row with columns of these names, or the lookup
-    ''' throws and the error is rethrown through VSTLError.
+    ''' throws and the error is rethrown through LANVOVEXError.
     ''' </summary>
     Private Sub FillRs()
         Dim dRow As DataTable
@@ -157,7 +157,7 @@ Partial Public Class bCustomerDefaults
             ' Clears only the local reference; the changes stay in the table held by rsMain.
             dRow = Nothing
         Catch exc As Exception
-            Throw VSTLError(exc, "FillRs", gModuleName)
+            Throw LANVOVEXError(exc, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -176,7 +176,7 @@ Partial Public Class bCustomerDefaults
             dtList = objdCustomerDefaults.GetList()
             Return dtList
         Catch exc As Exception
-            Throw VSTLError(exc, "GetList", gModuleName)
+            Throw LANVOVEXError(exc, "GetList", gModuleName)
         Finally
             ' Clearing the locals here does not affect the caller, because the return value has
             ' already been taken when Finally runs.
@@ -201,7 +201,7 @@ Partial Public Class bCustomerDefaults
             rsMain = objdCustomerDefaults.GetRecord(pTemplateCode, pCustFieldCode, Nothing)
 
             ' False is set only after the data call returns, so an exception from that call leaves
-            ' through VSTLError instead of returning False.
+            ' through LANVOVEXError instead of returning False.
             GetRecord = False
             If Not rsMain Is Nothing Then
                 If rsMain.Rows.Count > 0 Then
@@ -211,14 +211,14 @@ Partial Public Class bCustomerDefaults
             End If
             objdCustomerDefaults = Nothing
         Catch exc As Exception
-            Throw VSTLError(exc, "GetRecord", gModuleName)
+            Throw LANVOVEXError(exc, "GetRecord", gModuleName)
         End Try
     End Function
 
     ''' <summary>
     ''' Saves the current property values through rsMain. For any mode other than Add, rsMain must
     ''' already hold a row from a successful GetRecord. If it is Nothing or empty, FillRs fails and
-    ''' the error is rethrown through VSTLError. UpdateMode is passed ByRef but is only read here.
+    ''' the error is rethrown through LANVOVEXError. UpdateMode is passed ByRef but is only read here.
     ''' </summary>
     Public Function InsertUpdateRecord(ByRef UpdateMode As DataUpdateEnum) As Boolean
         Dim objdCustomerDefaults As New Solroza.Banking.CBS.CBSData.dCustomerDefaults
@@ -257,7 +257,7 @@ Partial Public Class bCustomerDefaults
 
             objdCustomerDefaults = Nothing
         Catch exc As Exception
-            Throw VSTLError(exc, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(exc, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 

@@ -175,7 +175,7 @@ Public Class bCustomerDelChnls
             End With
 
         Catch ex As System.Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
 		
 	End Sub
@@ -200,7 +200,7 @@ Public Class bCustomerDelChnls
 			End With
 			
 		Catch ex As System.Exception
-			Throw VSTLError(ex, "FillRs", gModuleName)
+			Throw LANVOVEXError(ex, "FillRs", gModuleName)
 		End Try
 		
 	End Sub
@@ -220,7 +220,7 @@ Public Class bCustomerDelChnls
             End If
 
         Catch ex As System.Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             TH = Nothing
         End Try
@@ -248,7 +248,7 @@ Public Class bCustomerDelChnls
             Return InsertUpdateRecord
 			
         Catch ex As System.Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             TH = Nothing
         End Try

@@ -300,7 +300,7 @@ Partial Public Class bCustomerDocReceived
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -338,7 +338,7 @@ Partial Public Class bCustomerDocReceived
                 .Item("OldScanDoc") = mvarOldScanDoc
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FilleRS", gModuleName)
+            Throw LANVOVEXError(ex, "FilleRS", gModuleName)
         End Try
     End Sub
 
@@ -360,7 +360,7 @@ Partial Public Class bCustomerDocReceived
             End If
             DCustomerDocReceived = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -389,7 +389,7 @@ Partial Public Class bCustomerDocReceived
             If InsertUpdateRecord = True Then
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     Public Function GetPendingDocumentDetails(ByVal pCustNo As Integer, ByVal pCustBaseType As Short, ByVal pCustCountry As Short, ByVal blnCategoryWise As Boolean) As DataTable
@@ -397,7 +397,7 @@ Partial Public Class bCustomerDocReceived
             Dim dCustomerDocReceived As New CBSData.dCustomerDocReceived()
             Return dCustomerDocReceived.GetPendingDocumentDetails(pCustNo, pCustBaseType, pCustCountry, blnCategoryWise)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPendingDocumentDetails", gModuleName)
+            Throw LANVOVEXError(ex, "GetPendingDocumentDetails", gModuleName)
         End Try
     End Function
 End Class

@@ -12,7 +12,7 @@ Public Class bCustomerDocument
     Inherits BusinessCommon
 
     ''' <summary>
-    ''' Passed to VSTLError so that wrapped exceptions name this class.
+    ''' Passed to LANVOVEXError so that wrapped exceptions name this class.
     ''' </summary>
     Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bCustomerDocument"
 
@@ -200,13 +200,13 @@ Public Class bCustomerDocument
                         CustomerTypeList = IIf(IsDBNull(!CustomerTypeList), "", !CustomerTypeList)
 
                     Catch ex As Exception
-                        Throw VSTLError(ex, "FillProperties", gModuleName)
+                        Throw LANVOVEXError(ex, "FillProperties", gModuleName)
 
                     End Try
                 End With
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -261,12 +261,12 @@ Public Class bCustomerDocument
 
                     End If
                 Catch ex As Exception
-                    Throw VSTLError(ex, "FillRs", gModuleName)
+                    Throw LANVOVEXError(ex, "FillRs", gModuleName)
 
                 End Try
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "FilleRS", gModuleName)
+            Throw LANVOVEXError(ex, "FilleRS", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -292,7 +292,7 @@ Public Class bCustomerDocument
 
             oCustomerDocument = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef UpdateMode As DataUpdateEnum) As Boolean
@@ -348,7 +348,7 @@ Public Class bCustomerDocument
             InsertUpdateRecord = ADORsOfficeUpdate
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -446,7 +446,7 @@ Public Class bCustomerDocument
                 cChanges.AddChanges(CorrectedBranchCode, iBatchID, "CustomerDocument", "CustomerTypeList", CStr(rsMain.Rows(0)("CustomerTypeList").ToString.Trim), "Old CustomerTypeList : " & CStr(rsMain.Rows(0)("CustomerTypeList").ToString.Trim), CStr(CustomerTypeList & "").Trim, "New CustomerTypeList: " & CStr(CustomerTypeList & "").Trim, TrnCode, 0, dtWorkingDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, TrnCode, 0, Nothing, Nothing)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
     End Sub
 End Class

@@ -52,7 +52,7 @@ Public Class bCustomerFields
             Type = IIf(IsDBNull(.Rows(0)("Type")), 0, .Rows(0)("Type"))
          End With
       Catch ex As Exception
-         Throw VSTLError(ex, "FillProperties", gModuleName)
+         Throw LANVOVEXError(ex, "FillProperties", gModuleName)
       End Try
 
    End Sub
@@ -67,7 +67,7 @@ Public Class bCustomerFields
             .Rows(0)("Type") = IIf(Type = 0, DBNull.Value, Type)
          End With
       Catch ex As Exception
-         Throw VSTLError(ex, "FillRs", gModuleName)
+         Throw LANVOVEXError(ex, "FillRs", gModuleName)
       End Try
 
    End Sub
@@ -82,7 +82,7 @@ Public Class bCustomerFields
 
          GetList = tDataRs
       Catch ex As Exception
-         Throw VSTLError(ex, "GetList", gModuleName)
+         Throw LANVOVEXError(ex, "GetList", gModuleName)
       Finally
          tDataRs = Nothing
          clsCustomerFields = Nothing
@@ -115,7 +115,7 @@ Public Class bCustomerFields
 
          clsCustomerFields = Nothing
       Catch ex As Exception
-         Throw VSTLError(ex, "GetRecord", gModuleName)
+         Throw LANVOVEXError(ex, "GetRecord", gModuleName)
       End Try
 
    End Function
@@ -156,7 +156,7 @@ Public Class bCustomerFields
 
          clsCustomerFields = Nothing
       Catch ex As Exception
-         Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+         Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
       End Try
 
    End Function

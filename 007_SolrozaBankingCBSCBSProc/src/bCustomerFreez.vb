@@ -182,7 +182,7 @@ Public Class bCustomerFreez
                 mvarFreezType = IIf(IsDBNull(.Rows(0).Item("FreezType")), 0, .Rows(0).Item("FreezType"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
 	End Sub
 
@@ -209,7 +209,7 @@ Public Class bCustomerFreez
                 .Rows(0).Item("FreezType") = IIf(mvarFreezType = 0, DBNull.Value, mvarFreezType)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -227,7 +227,7 @@ Public Class bCustomerFreez
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             mobjData = Nothing
         End Try
@@ -270,7 +270,7 @@ Public Class bCustomerFreez
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             mobjData = Nothing
         End Try
@@ -300,7 +300,7 @@ Public Class bCustomerFreez
                 PrevReason = ""
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByCustNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByCustNo", gModuleName)
         Finally
             mobjData = Nothing
         End Try

@@ -80,7 +80,7 @@ Public Class bCustomerGroupMaster
             code = .Rows(0)("Code")
          End With
       Catch ex As Exception
-         Throw VSTLError(ex, "FillProperties", gModuleName)
+         Throw LANVOVEXError(ex, "FillProperties", gModuleName)
       End Try
 
    End Sub
@@ -98,7 +98,7 @@ Public Class bCustomerGroupMaster
 
          End With
       Catch ex As Exception
-         Throw VSTLError(ex, "FillRs", gModuleName)
+         Throw LANVOVEXError(ex, "FillRs", gModuleName)
       End Try
 
    End Sub
@@ -120,7 +120,7 @@ Public Class bCustomerGroupMaster
             GetRecord = True
          End If
       Catch ex As Exception
-         Throw VSTLError(ex, "GetRecord", gModuleName)
+         Throw LANVOVEXError(ex, "GetRecord", gModuleName)
       Finally
          clsCustomerGroupMaster = Nothing
       End Try
@@ -174,7 +174,7 @@ Public Class bCustomerGroupMaster
             ADDChangeHistory(9999, "CustomerGroupMaster", "Code", code, "New Code " & code, code, 0, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, code, 0, Nothing, Nothing, 0)
          End If
       Catch ex As Exception
-         Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+         Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
       End Try
 
    End Function
@@ -188,7 +188,7 @@ Public Class bCustomerGroupMaster
 
          UpdateCmdByExc = clsCustomerGroupMaster.UpdateCmdByExc(pCustIds, pGroupNo)
       Catch ex As Exception
-         Throw VSTLError(ex, "UpdateCmdByExc", gModuleName)
+         Throw LANVOVEXError(ex, "UpdateCmdByExc", gModuleName)
       Finally
          clsCustomerGroupMaster = Nothing
       End Try
@@ -205,7 +205,7 @@ Public Class bCustomerGroupMaster
          clsCustomerGroupMaster = New dCustomerGroupMaster
          GetList = clsCustomerGroupMaster.GetList
       Catch ex As Exception
-         Throw VSTLError(ex, "GetList", gModuleName)
+         Throw LANVOVEXError(ex, "GetList", gModuleName)
       Finally
          clsCustomerGroupMaster = Nothing
       End Try
@@ -222,7 +222,7 @@ Public Class bCustomerGroupMaster
          clsCustomerGroupMaster = New dCustomerGroupMaster
          GetCustListByGroupID = clsCustomerGroupMaster.GetCustListByGroupID(pFromCustId, pToCustId, pGroupId, pInner)
       Catch ex As Exception
-         Throw VSTLError(ex, "GetCustListByGroupID", gModuleName)
+         Throw LANVOVEXError(ex, "GetCustListByGroupID", gModuleName)
       Finally
          clsCustomerGroupMaster = Nothing
       End Try
@@ -238,7 +238,7 @@ Public Class bCustomerGroupMaster
          clsCustomerGroupMaster = New dCustomerGroupMaster
          GetCustListByGroupIDForView = clsCustomerGroupMaster.GetCustListByGroupIDForView(pFromCustId, pToCustId, pGroupId, pInner)
       Catch ex As Exception
-         Throw VSTLError(ex, "GetCustListByGroupID", gModuleName)
+         Throw LANVOVEXError(ex, "GetCustListByGroupID", gModuleName)
       Finally
          clsCustomerGroupMaster = Nothing
       End Try
@@ -256,7 +256,7 @@ Public Class bCustomerGroupMaster
          clsCustomerGroupMaster = New dCustomerGroupMaster
          GetCustDetailsByGroupID = clsCustomerGroupMaster.GetCustDetailsByGroupID(pGroupId)
       Catch ex As Exception
-         Throw VSTLError(ex, "GetCustDetailsByGroupID", gModuleName)
+         Throw LANVOVEXError(ex, "GetCustDetailsByGroupID", gModuleName)
       Finally
          clsCustomerGroupMaster = Nothing
       End Try
@@ -273,7 +273,7 @@ Public Class bCustomerGroupMaster
          clsCustomerGroupMaster = New dCustomerGroupMaster
          GetCustReportByGroupID = clsCustomerGroupMaster.GetCustReportByGroupID(pGroupId)
       Catch ex As Exception
-         Throw VSTLError(ex, "GetCustReportByGroupID", gModuleName)
+         Throw LANVOVEXError(ex, "GetCustReportByGroupID", gModuleName)
       Finally
          clsCustomerGroupMaster = Nothing
       End Try
@@ -329,7 +329,7 @@ Public Class bCustomerGroupMaster
 			End If
 			Return rsTmp
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetStatementListForMultipleAc", gModuleName)
+			Throw LANVOVEXError(ex, "GetStatementListForMultipleAc", gModuleName)
 		Finally
 			clsCustomerGroupMaster = Nothing
 		End Try
@@ -346,7 +346,7 @@ Public Class bCustomerGroupMaster
          clsCustomerGroupMaster = New dCustomerGroupMaster
          GetNextCode = clsCustomerGroupMaster.GetNextCode()
       Catch ex As Exception
-         Throw VSTLError(ex, "GetNextCode", gModuleName)
+         Throw LANVOVEXError(ex, "GetNextCode", gModuleName)
       Finally
          clsCustomerGroupMaster = Nothing
       End Try
@@ -364,7 +364,7 @@ Public Class bCustomerGroupMaster
          DeleteGroup = clsCustomerGroupMaster.DeleteGroup(GroupCode)
          clsCustomerGroupMaster = Nothing
       Catch ex As Exception
-         Throw VSTLError(ex, "DeleteGroup", gModuleName)
+         Throw LANVOVEXError(ex, "DeleteGroup", gModuleName)
       Finally
          clsCustomerGroupMaster = Nothing
       End Try
@@ -384,7 +384,7 @@ Public Class bCustomerGroupMaster
 
          clsCustomerGroupMaster = Nothing
       Catch ex As Exception
-         Throw VSTLError(ex, "GetCustGroupIDByAcNo", gModuleName)
+         Throw LANVOVEXError(ex, "GetCustGroupIDByAcNo", gModuleName)
       End Try
 
    End Function
@@ -448,7 +448,7 @@ Public Class bCustomerGroupMaster
 
          rsTmp = Nothing
       Catch ex As Exception
-         Throw VSTLError(ex, "RecordChanges", gModuleName)
+         Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
       End Try
 
    End Sub

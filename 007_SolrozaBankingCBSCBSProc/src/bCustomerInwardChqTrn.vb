@@ -430,7 +430,7 @@ Partial Public Class bCustomerInwardChqTrn
         Catch ex As Exception
             ' The exception is rethrown wrapped with the function and module names, so callers see
             ' the error and where it came from.
-            Throw VSTLError(ex, cFunName, gModuleName)
+            Throw LANVOVEXError(ex, cFunName, gModuleName)
         Finally
             da = Nothing
         End Try
@@ -469,7 +469,7 @@ Partial Public Class bCustomerInwardChqTrn
                 FillProperties()
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, cFunName, gModuleName)
+            Throw LANVOVEXError(ex, cFunName, gModuleName)
         Finally
             da = Nothing
         End Try
@@ -489,7 +489,7 @@ Partial Public Class bCustomerInwardChqTrn
                 GetPatternName = ""
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, cFunName, gModuleName)
+            Throw LANVOVEXError(ex, cFunName, gModuleName)
         Finally
             rsTemp = Nothing
         End Try
@@ -510,7 +510,7 @@ Partial Public Class bCustomerInwardChqTrn
             da = New dCustomerInwardChqTrn
             DeleteChequeBookAuthorised = da.DeleteChequeBookAuthorised(pBranchId, pAcNo, pPages, pSeries, pStartNo)
         Catch ex As Exception
-            Throw VSTLError(ex, cFunName, gModuleName)
+            Throw LANVOVEXError(ex, cFunName, gModuleName)
 
         Finally
             da = Nothing

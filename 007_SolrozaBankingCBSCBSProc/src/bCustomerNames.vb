@@ -155,7 +155,7 @@ Public Class bCustomerNames
 				
 			End With
 		Catch ex As Exception
-			Throw VSTLError(ex, "FillProperties", gModuleName)
+			Throw LANVOVEXError(ex, "FillProperties", gModuleName)
 		End Try
 	End Sub
 	
@@ -184,7 +184,7 @@ Public Class bCustomerNames
 			End With
 		Catch ex As Exception
 			
-			Throw VSTLError(ex, "FillRs", gModuleName)
+			Throw LANVOVEXError(ex, "FillRs", gModuleName)
 		End Try
 	End Sub
 	
@@ -205,7 +205,7 @@ Public Class bCustomerNames
 				GetRecord = True
 			End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetRecord", gModuleName)
+			Throw LANVOVEXError(ex, "GetRecord", gModuleName)
 		Finally
 			objData = Nothing
 		End Try
@@ -243,7 +243,7 @@ Public Class bCustomerNames
 			End If
 		Catch ex As Exception
 			
-			Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+			Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 			
 		Finally
 			objData = Nothing
@@ -281,7 +281,7 @@ Public Class bCustomerNames
 			End If
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "IsValid", gModuleName)
+			Throw LANVOVEXError(ex, "IsValid", gModuleName)
 		End Try
 		
 	End Function
@@ -373,7 +373,7 @@ Public Class bCustomerNames
 			End With
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "RecordChanges", gModuleName)
+			Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
 		Finally
 			objRunningNumbers = Nothing
 			oHistory = Nothing
@@ -416,7 +416,7 @@ Public Class bCustomerNames
 			End If
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "ReverseDetails", gModuleName)
+			Throw LANVOVEXError(ex, "ReverseDetails", gModuleName)
 		Finally
 			objCustomerNames = Nothing
 		End Try

@@ -133,7 +133,7 @@ Public Class bCustomerNominee
                 NomineeCustNo = IIf(IsDBNull(.Rows(0).Item("NomineeCustNo")), 0, .Rows(0).Item("NomineeCustNo"))
             End With
         Catch ex As Exception
-            Throw (VSTLError(ex, "FillProperties", gModuleName))
+            Throw (LANVOVEXError(ex, "FillProperties", gModuleName))
         End Try
     End Sub
 
@@ -162,7 +162,7 @@ Public Class bCustomerNominee
                 .Rows(0).Item("NomineeCustNo") = NomineeCustNo
             End With
         Catch ex As Exception
-            Throw (VSTLError(ex, "FillRs", gModuleName))
+            Throw (LANVOVEXError(ex, "FillRs", gModuleName))
         End Try
     End Sub
 
@@ -180,7 +180,7 @@ Public Class bCustomerNominee
                 Return (dNominee.GetList(lgCustNo, lgBranchCode))
             End If
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetList", gModuleName))
+            Throw (LANVOVEXError(ex, "GetList", gModuleName))
         Finally
             dNominee = Nothing
         End Try
@@ -200,7 +200,7 @@ Public Class bCustomerNominee
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetRecord", gModuleName))
+            Throw (LANVOVEXError(ex, "GetRecord", gModuleName))
         Finally
             dNominee = Nothing
         End Try
@@ -230,7 +230,7 @@ Public Class bCustomerNominee
                 FillProperties()
             End If
         Catch ex As Exception
-            Throw (VSTLError(ex, "InsertUpdateRecord", gModuleName))
+            Throw (LANVOVEXError(ex, "InsertUpdateRecord", gModuleName))
         End Try
     End Function
 
@@ -248,7 +248,7 @@ Public Class bCustomerNominee
                 RemoveContents = (dNominee.RemoveContents(lgCustNo, lgBranchId))
             End If
         Catch ex As Exception
-            Throw (VSTLError(ex, "RemoveContents", gModuleName))
+            Throw (LANVOVEXError(ex, "RemoveContents", gModuleName))
         Finally
             dNominee = Nothing
         End Try
@@ -295,7 +295,7 @@ Public Class bCustomerNominee
             End If
 
         Catch ex As Exception
-            Throw (VSTLError(ex, "ReverseNomineeDetails", gModuleName))
+            Throw (LANVOVEXError(ex, "ReverseNomineeDetails", gModuleName))
         Finally
             dNominee = Nothing
         End Try

@@ -46,7 +46,7 @@ Public Class bCustomerNomineeColl
 
             Item = CType(mcolCustNominees.Item(Index), bCustomerNominee)
         Catch ex As Exception
-            Throw VSTLError(ex, "Item", gModuleName)
+            Throw LANVOVEXError(ex, "Item", gModuleName)
         End Try
 	End Function
 
@@ -60,7 +60,7 @@ Public Class bCustomerNomineeColl
             mcolCustNominees.Remove(CInt(Index))
             Delete = True
         Catch ex As Exception
-            Throw VSTLError(ex, "Delete", gModuleName)
+            Throw LANVOVEXError(ex, "Delete", gModuleName)
         End Try
 	End Function
 
@@ -96,7 +96,7 @@ Public Class bCustomerNomineeColl
             mcolCustNominees.Add(MyCustomerNominee, CStr(lngMaxNum))
             Add = True
         Catch ex As Exception
-            Throw VSTLError(ex, "Add", gModuleName)
+            Throw LANVOVEXError(ex, "Add", gModuleName)
         Finally
             MyCustomerNominee = Nothing
             objNominee = Nothing
@@ -123,7 +123,7 @@ Public Class bCustomerNomineeColl
 
             Me.FillCollection(dt)
         Catch ex As Exception
-            Throw VSTLError(ex, SubName, gModuleName)
+            Throw LANVOVEXError(ex, SubName, gModuleName)
         Finally
             bCustNominee = Nothing
         End Try
@@ -151,7 +151,7 @@ Public Class bCustomerNomineeColl
             Next dRow
 
         Catch ex As Exception
-            Throw VSTLError(ex, SubName, gModuleName)
+            Throw LANVOVEXError(ex, SubName, gModuleName)
         Finally
             ' Runs even on an empty table. Call InitNewCustNominee again before Add after a load.
             Me.MyCustNominee = Nothing
@@ -170,7 +170,7 @@ Public Class bCustomerNomineeColl
                 Next
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, SubName, gModuleName)
+            Throw LANVOVEXError(ex, SubName, gModuleName)
         End Try
     End Sub
 
@@ -181,7 +181,7 @@ Public Class bCustomerNomineeColl
             MyCustNominee = New bCustomerNominee
             Return Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, SubName, gModuleName)
+            Throw LANVOVEXError(ex, SubName, gModuleName)
         End Try
     End Function
 
@@ -289,7 +289,7 @@ Public Class bCustomerNomineeColl
             End With
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, SubName, gModuleName)
+            Throw LANVOVEXError(ex, SubName, gModuleName)
         Finally
             MyCustomerNominee = Nothing
             MyCustomerNomineeColl = Nothing

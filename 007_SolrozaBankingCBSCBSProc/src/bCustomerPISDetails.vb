@@ -349,7 +349,7 @@ Public Class bCustomerPISDetails
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             ObjdCustomerPISDetails = Nothing
         End Try
@@ -405,7 +405,7 @@ Public Class bCustomerPISDetails
 
             Return blnTemp
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
 
     End Function
@@ -418,7 +418,7 @@ Public Class bCustomerPISDetails
             ObjdCustomerPISDetails = New dCustomerPISDetails
             GetList = ObjdCustomerPISDetails.GetList()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             ObjdCustomerPISDetails = Nothing
         End Try
@@ -433,7 +433,7 @@ Public Class bCustomerPISDetails
             ' The next code is produced by the data layer from the customer name given.
             GetNextNriOcbCode = ObjdCustomerPISDetails.GetNextNriOcbCode(pCustomerName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextNriOcbCode", gModuleName)
+            Throw LANVOVEXError(ex, "GetNextNriOcbCode", gModuleName)
         End Try
 
     End Function
@@ -463,7 +463,7 @@ Public Class bCustomerPISDetails
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "Pass", gModuleName)
+            Throw LANVOVEXError(ex, "Pass", gModuleName)
         Finally
             ObjCustomerPISDetails = Nothing
         End Try
@@ -508,7 +508,7 @@ Public Class bCustomerPISDetails
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Reject", gModuleName)
+            Throw LANVOVEXError(ex, "Reject", gModuleName)
         Finally
             ObjCustomerPISDetails = Nothing
             objChangeHistory = Nothing
@@ -546,7 +546,7 @@ Public Class bCustomerPISDetails
                 Next
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "ReverseOldCustomerValues", gModuleName)
+            Throw LANVOVEXError(ex, "ReverseOldCustomerValues", gModuleName)
         Finally
             objChangeHistory = Nothing
             tblChanges = Nothing
@@ -646,7 +646,7 @@ Public Class bCustomerPISDetails
 
             RecordChanges = blnTemp
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         Finally
             objRunningNumbers = Nothing
             objChangeHistory = Nothing

@@ -20,7 +20,7 @@ Public Class bCustomerPartners
                 Return (dPartners.GetList(lgCustNo, lgBranchCode))
             End If
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetList", "bCustomerPartners"))
+            Throw (LANVOVEXError(ex, "GetList", "bCustomerPartners"))
         Finally
             dPartners = Nothing
         End Try
@@ -34,7 +34,7 @@ Public Class bCustomerPartners
             rsMain = dPartners.GetRecord(AutoNo)
             Return rsMain
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetRecord", "bCustomerPartners"))
+            Throw (LANVOVEXError(ex, "GetRecord", "bCustomerPartners"))
         Finally
             dPartners = Nothing
         End Try
@@ -47,7 +47,7 @@ Public Class bCustomerPartners
         Try
             Return dPartners.InsertUpdateRecord(dt)
         Catch ex As Exception
-            Throw (VSTLError(ex, "InsertUpdateRecord", "bCustomerPartners"))
+            Throw (LANVOVEXError(ex, "InsertUpdateRecord", "bCustomerPartners"))
         Finally
             dPartners = Nothing
         End Try

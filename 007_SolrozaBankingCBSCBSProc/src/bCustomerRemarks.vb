@@ -119,7 +119,7 @@ Public Class bCustomerRemarks
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -145,7 +145,7 @@ Public Class bCustomerRemarks
             r = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -170,7 +170,7 @@ Public Class bCustomerRemarks
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             clsTemp = Nothing
         End Try
@@ -213,7 +213,7 @@ Public Class bCustomerRemarks
             InsertUpdateRecord = lgStatus
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             clsTemp = Nothing
         End Try
@@ -232,7 +232,7 @@ Public Class bCustomerRemarks
             Return clsTemp.GetList(lgCustNo)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             clsTemp = Nothing
         End Try
@@ -281,7 +281,7 @@ Public Class bCustomerRemarks
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ReverseRemarksDetails", gModuleName)
+            Throw LANVOVEXError(ex, "ReverseRemarksDetails", gModuleName)
         End Try
 
         Return lgStatus

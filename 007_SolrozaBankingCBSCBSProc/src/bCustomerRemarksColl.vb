@@ -86,7 +86,7 @@ Public Class bCustomerRemarksColl
             Add = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Add", gModuleName)
+            Throw LANVOVEXError(ex, "Add", gModuleName)
         Finally
             objTemp = Nothing
         End Try
@@ -115,7 +115,7 @@ Public Class bCustomerRemarksColl
             'Fill the record into the collection
             FillCollection(rsTemp)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecords", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecords", gModuleName)
         Finally
             clsCust = Nothing
         End Try
@@ -143,7 +143,7 @@ Public Class bCustomerRemarksColl
             Next
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillCollection", gModuleName)
+            Throw LANVOVEXError(ex, "FillCollection", gModuleName)
         End Try
     End Sub
 
@@ -160,7 +160,7 @@ Public Class bCustomerRemarksColl
                 Next
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveContents", gModuleName)
+            Throw LANVOVEXError(ex, "RemoveContents", gModuleName)
         End Try
     End Sub
 
@@ -260,7 +260,7 @@ Public Class bCustomerRemarksColl
             Save = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Save", gModuleName)
+            Throw LANVOVEXError(ex, "Save", gModuleName)
         Finally
             objActiveRemarks = Nothing
             objMainRemarks = Nothing

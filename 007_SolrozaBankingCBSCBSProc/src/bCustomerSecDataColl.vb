@@ -133,7 +133,7 @@ Public Class bCustomerSecDataColl
             '------------------------------------------------------------------------------------
             InsertUpdateRecord = True
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw basGen.LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -170,7 +170,7 @@ Public Class bCustomerSecDataColl
             Add = True
             I_SecurityObj = Nothing
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw basGen.LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -207,7 +207,7 @@ Public Class bCustomerSecDataColl
             End If
             I_SecurityObj = Nothing
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetRecords", g_modName)
+            Throw basGen.LANVOVEXError(ex, "GetRecords", g_modName)
         End Try
 
     End Sub
@@ -258,7 +258,7 @@ Public Class bCustomerSecDataColl
             ' before the next Add.
             SecDataObj = Nothing
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw basGen.LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
 
     End Sub
@@ -301,7 +301,7 @@ Public Class bCustomerSecDataColl
             Next I
             SecDataObj = Nothing
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "FillCollectionBySerialNo", g_modName)
+            Throw basGen.LANVOVEXError(ex, "FillCollectionBySerialNo", g_modName)
         End Try
 
     End Sub
@@ -321,7 +321,7 @@ Public Class bCustomerSecDataColl
                 Next
             End If
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "RemoveContents", g_modName)
+            Throw basGen.LANVOVEXError(ex, "RemoveContents", g_modName)
         End Try
 
     End Sub

@@ -159,7 +159,7 @@ Public Class bCustomerSecurityData
             With rsMain
                 ' Null columns become 0 or "" so the typed properties never hold DBNull. With
                 ' Option Strict Off the column value is converted at run time, so a value outside
-                ' the Short range for a Short property throws and is rethrown through VSTLError.
+                ' the Short range for a Short property throws and is rethrown through LANVOVEXError.
                 BranchCode = IIf(IsDBNull(.Rows(0).Item("BranchCode")), 0, .Rows(0).Item("BranchCode"))
                 CustNo = IIf(IsDBNull(.Rows(0).Item("CustNo")), 0, .Rows(0).Item("CustNo"))
                 SecurityCrLineNo = IIf(IsDBNull(.Rows(0).Item("SecurityCrLineNo")), 0, .Rows(0).Item("SecurityCrLineNo"))
@@ -177,7 +177,7 @@ Public Class bCustomerSecurityData
                 SecurityType = IIf(IsDBNull(.Rows(0).Item("SecurityType")), 0, .Rows(0).Item("SecurityType"))
             End With
         Catch exc As Exception
-            Throw VSTLError(exc, "FillProperties", g_modName)
+            Throw LANVOVEXError(exc, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -209,7 +209,7 @@ Public Class bCustomerSecurityData
                 .Rows(0).Item("SecurityType") = SecurityType
             End With
         Catch exc As Exception
-            Throw VSTLError(exc, "FillRs", g_modName)
+            Throw LANVOVEXError(exc, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -231,7 +231,7 @@ Public Class bCustomerSecurityData
             End If
             rsData = Nothing
         Catch exc As Exception
-            Throw VSTLError(exc, "GetRecord", g_modName)
+            Throw LANVOVEXError(exc, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -261,7 +261,7 @@ Public Class bCustomerSecurityData
             End If
             Exit Function
         Catch exc As Exception
-            Throw VSTLError(exc, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(exc, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -282,7 +282,7 @@ Public Class bCustomerSecurityData
             End If
             GetList = Nothing
         Catch exc As Exception
-            Throw VSTLError(exc, "GetList", g_modName)
+            Throw LANVOVEXError(exc, "GetList", g_modName)
         End Try
     End Function
 
@@ -298,7 +298,7 @@ Public Class bCustomerSecurityData
             End If
             GetList_SerialNo = Nothing
         Catch exc As Exception
-            Throw VSTLError(exc, "GetList_SerialNo", g_modName)
+            Throw LANVOVEXError(exc, "GetList_SerialNo", g_modName)
         End Try
     End Function
 
@@ -314,7 +314,7 @@ Public Class bCustomerSecurityData
             End If
             GetSecurityDataListForDisplay = Nothing
         Catch exc As Exception
-            Throw VSTLError(exc, "GetSecurityDataListForDisplay", g_modName)
+            Throw LANVOVEXError(exc, "GetSecurityDataListForDisplay", g_modName)
         End Try
     End Function
 
@@ -330,7 +330,7 @@ Public Class bCustomerSecurityData
             End If
             GetSecurityDataListForDisplayAdd = Nothing
         Catch exc As Exception
-            Throw VSTLError(exc, "GetSecurityDataListForDisplayForAdd", g_modName)
+            Throw LANVOVEXError(exc, "GetSecurityDataListForDisplayForAdd", g_modName)
         End Try
     End Function
 
@@ -346,7 +346,7 @@ Public Class bCustomerSecurityData
             End If
             GetSecurityDataList = Nothing
         Catch exc As Exception
-            Throw VSTLError(exc, "GetSecurityDataList", g_modName)
+            Throw LANVOVEXError(exc, "GetSecurityDataList", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -358,7 +358,7 @@ Public Class bCustomerSecurityData
         Try
             Return rsData.GetSecurityDataListForLien(pCustNo, pSecLineNo, pSerialNo)
         Catch exc As Exception
-            Throw VSTLError(exc, "GetSecurityDataList", g_modName)
+            Throw LANVOVEXError(exc, "GetSecurityDataList", g_modName)
         End Try
     End Function
 
@@ -374,7 +374,7 @@ Public Class bCustomerSecurityData
             End If
             GetSecurityDataListForDisplayForBG = Nothing
         Catch exc As Exception
-            Throw VSTLError(exc, "GetSecurityDataListForDisplayForBG", g_modName)
+            Throw LANVOVEXError(exc, "GetSecurityDataListForDisplayForBG", g_modName)
         End Try
     End Function
 

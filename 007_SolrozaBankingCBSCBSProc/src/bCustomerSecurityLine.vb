@@ -296,7 +296,7 @@ Public Class bCustomerSecurityLine
                 AuthorityNature = IIf(IsDBNull(.Rows(0)("AuthorityNature")), "", .Rows(0)("AuthorityNature"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -346,7 +346,7 @@ Public Class bCustomerSecurityLine
                 .Rows(0)("AuthorityNature") = IIf(AuthorityNature = "", DBNull.Value, AuthorityNature)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -383,7 +383,7 @@ Public Class bCustomerSecurityLine
             dCustSecLine = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -437,7 +437,7 @@ Public Class bCustomerSecurityLine
 
             DCustSecLine = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
 
     End Function
@@ -456,7 +456,7 @@ Public Class bCustomerSecurityLine
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByCustNo", g_modName)
+            Throw LANVOVEXError(ex, "GetListByCustNo", g_modName)
         End Try
     End Function
 
@@ -469,7 +469,7 @@ Public Class bCustomerSecurityLine
             dCustSecLine = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteFromDummyTables", g_modName)
+            Throw LANVOVEXError(ex, "DeleteFromDummyTables", g_modName)
         End Try
     End Function
 
@@ -496,7 +496,7 @@ Public Class bCustomerSecurityLine
             bSecurityNature = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "foundInPool", g_modName)
+            Throw LANVOVEXError(ex, "foundInPool", g_modName)
         End Try
     End Function
 
@@ -551,7 +551,7 @@ Public Class bCustomerSecurityLine
             DCustSecLine = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordAll", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordAll", g_modName)
         End Try
 
     End Function
@@ -572,7 +572,7 @@ Public Class bCustomerSecurityLine
             bStatstics = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsReqd", g_modName)
+            Throw LANVOVEXError(ex, "InsReqd", g_modName)
         End Try
     End Function
 
@@ -691,7 +691,7 @@ Public Class bCustomerSecurityLine
 
             AddSecurityDetails = blnOKToContinue
         Catch ex As Exception
-            Throw VSTLError(ex, "AddSecurityDetails", g_modName)
+            Throw LANVOVEXError(ex, "AddSecurityDetails", g_modName)
         End Try
     End Function
     Public Function GetListForModify(ByVal lngCustNo As Integer) As DataTable
@@ -708,7 +708,7 @@ Public Class bCustomerSecurityLine
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForModify", g_modName)
+            Throw LANVOVEXError(ex, "GetListForModify", g_modName)
         End Try
 
     End Function
@@ -729,7 +729,7 @@ Public Class bCustomerSecurityLine
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PassReject", g_modName)
+            Throw LANVOVEXError(ex, "PassReject", g_modName)
         End Try
     End Function
     Public Function GetAvailableDrawingPower(ByVal lgCustNo As Integer, ByVal vWorkingDate As Date) As Decimal
@@ -739,7 +739,7 @@ Public Class bCustomerSecurityLine
             GetAvailableDrawingPower = dCustomerSecurityLine.GetAvailableDrawingPower(lgCustNo, vWorkingDate)
             dCustomerSecurityLine = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAvailableDrawingPower", g_modName)
+            Throw LANVOVEXError(ex, "GetAvailableDrawingPower", g_modName)
         End Try
     End Function
 
@@ -756,7 +756,7 @@ Public Class bCustomerSecurityLine
                 GetDistSecurityListForChgReg = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDistSecurityListForChgReg", g_modName)
+            Throw LANVOVEXError(ex, "GetDistSecurityListForChgReg", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -776,7 +776,7 @@ Public Class bCustomerSecurityLine
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateSecurityUsedAmount", g_modName)
+            Throw LANVOVEXError(ex, "UpdateSecurityUsedAmount", g_modName)
         End Try
     End Function
 
@@ -842,7 +842,7 @@ Public Class bCustomerSecurityLine
             bBnkParam = Nothing
             bStockTrn = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateStockSchedule", g_modName)
+            Throw LANVOVEXError(ex, "GenerateStockSchedule", g_modName)
         End Try
     End Function
 
@@ -863,7 +863,7 @@ Public Class bCustomerSecurityLine
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidCustomer", g_modName)
+            Throw LANVOVEXError(ex, "IsValidCustomer", g_modName)
         End Try
     End Function
 

@@ -448,7 +448,7 @@ Public Class bCustomerSecurityMaster
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
 
     End Sub
@@ -493,7 +493,7 @@ Public Class bCustomerSecurityMaster
                 .Rows(0).Item("ShadowUsedAmt") = IIf(ShadowUsedAmt = 0, DBNull.Value, ShadowUsedAmt)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
 
     End Sub
@@ -540,7 +540,7 @@ Public Class bCustomerSecurityMaster
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -591,7 +591,7 @@ Public Class bCustomerSecurityMaster
                 InsertUpdateRecord = blInsertUpdateRecord
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
 
     End Function
@@ -632,7 +632,7 @@ Public Class bCustomerSecurityMaster
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "AddUpdateSecurityDataCollection", g_modName)
+            Throw LANVOVEXError(ex, "AddUpdateSecurityDataCollection", g_modName)
         End Try
 
     End Function
@@ -664,7 +664,7 @@ Public Class bCustomerSecurityMaster
             End With
             objSecData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSecurityDataDispList", g_modName)
+            Throw LANVOVEXError(ex, "GetSecurityDataDispList", g_modName)
         End Try
 
     End Function
@@ -696,7 +696,7 @@ Public Class bCustomerSecurityMaster
             End With
             objStatistics = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "IsCleanSecurity", g_modName)
+            Throw LANVOVEXError(ex, "IsCleanSecurity", g_modName)
         End Try
 
     End Function
@@ -710,7 +710,7 @@ Public Class bCustomerSecurityMaster
             End With
             objSecMst = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextSecCrLineNo", g_modName)
+            Throw LANVOVEXError(ex, "GetNextSecCrLineNo", g_modName)
         End Try
 
     End Function
@@ -751,7 +751,7 @@ Public Class bCustomerSecurityMaster
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "PassReject", g_modName)
+            Throw LANVOVEXError(ex, "PassReject", g_modName)
         End Try
 
     End Function
@@ -818,7 +818,7 @@ Public Class bCustomerSecurityMaster
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
         End Try
 
     End Function
@@ -843,7 +843,7 @@ Public Class bCustomerSecurityMaster
                 GetAvailableDrawingPower = .GetAvailableDrawingPower(lgCustNo, vWorkingDate, pMaxRenesalDate)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAvailableDrawingPower", g_modName)
+            Throw LANVOVEXError(ex, "GetAvailableDrawingPower", g_modName)
         End Try
     End Function
 
@@ -860,7 +860,7 @@ Public Class bCustomerSecurityMaster
                 Return dteSecurity
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDistSecurityListForChgReg", g_modName)
+            Throw LANVOVEXError(ex, "GetDistSecurityListForChgReg", g_modName)
         End Try
     End Function
 
@@ -875,7 +875,7 @@ Public Class bCustomerSecurityMaster
             If GetListByCustNo.Rows.Count = 0 Then Return GetListByCustNo
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByCustNo", g_modName)
+            Throw LANVOVEXError(ex, "GetListByCustNo", g_modName)
         End Try
     End Function
 
@@ -889,7 +889,7 @@ Public Class bCustomerSecurityMaster
             If GetListForModify.Rows.Count = 0 Then Return GetListForModify
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForModify", g_modName)
+            Throw LANVOVEXError(ex, "GetListForModify", g_modName)
         End Try
     End Function
 

@@ -177,7 +177,7 @@ Public Class bCustomerSignatures
         Catch myError As Exception
             ' Errors are wrapped with the method name and module name before being rethrown, so
             ' callers see one error type from this class.
-            Throw VSTLError(myError, "FillProperties", g_modName)
+            Throw LANVOVEXError(myError, "FillProperties", g_modName)
         Finally
 
 
@@ -233,7 +233,7 @@ Public Class bCustomerSignatures
 
             End With
         Catch myError As Exception
-            Throw VSTLError(myError, "FillRs", g_modName)
+            Throw LANVOVEXError(myError, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -253,7 +253,7 @@ Public Class bCustomerSignatures
             End If
             oDatCustomerSignatures = Nothing
         Catch myError As Exception
-            Throw VSTLError(myError, "GetRecord", g_modName)
+            Throw LANVOVEXError(myError, "GetRecord", g_modName)
         End Try
         Return GetRecordRet
     End Function
@@ -293,7 +293,7 @@ Public Class bCustomerSignatures
             InsertUpdateRecord = oDatCustomerSignatures.InsertUpdateRecord(rsMain)
             Exit Function
         Catch myError As Exception
-            Throw VSTLError(myError, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(myError, "InsertUpdateRecord", g_modName)
         Finally
 
 
@@ -322,7 +322,7 @@ Public Class bCustomerSignatures
                 End If
             End While
         Catch myError As Exception
-            Throw VSTLError(myError, "FillRsWithImages", g_modName)
+            Throw LANVOVEXError(myError, "FillRsWithImages", g_modName)
         End Try
     End Sub
 
@@ -354,7 +354,7 @@ Public Class bCustomerSignatures
 
 
         Catch myError As Exception
-            Throw VSTLError(myError, "FillImageFromRS", g_modName)
+            Throw LANVOVEXError(myError, "FillImageFromRS", g_modName)
         End Try
     End Sub
 
@@ -362,7 +362,7 @@ Public Class bCustomerSignatures
         Try
             Dim objDatCustomerSignatures As New dCustomerSignatures
         Catch myError As Exception
-            Throw VSTLError(myError, "Pass", g_modName)
+            Throw LANVOVEXError(myError, "Pass", g_modName)
         End Try
     End Function
     Public Function IsValid(pCustNo As Int32) As Boolean
@@ -416,7 +416,7 @@ Public Class bCustomerSignatures
             GetRecord(pCustNo)
             Exit Function
         Catch myError As Exception
-            Throw VSTLError(myError, "Pass", g_modName)
+            Throw LANVOVEXError(myError, "Pass", g_modName)
         End Try
     End Function
 
@@ -430,7 +430,7 @@ Public Class bCustomerSignatures
             IsPhotoSignUnAuthorised = oDatCustomerSignatures.IsPhotoSignUnAuthorised(CustAcNo, blnIsAcNo)
             oDatCustomerSignatures = Nothing
         Catch myError As Exception
-            Throw VSTLError(myError, "IsPhotoSignUnAuthorised", g_modName)
+            Throw LANVOVEXError(myError, "IsPhotoSignUnAuthorised", g_modName)
         End Try
     End Function
     Public Function IsSignatoriesPhotoSignUnAuthorised(ByVal CustAcNo As Long, ByVal pSignatoriesNo As Int32) As Boolean
@@ -439,7 +439,7 @@ Public Class bCustomerSignatures
             IsSignatoriesPhotoSignUnAuthorised = oDatCustomerSignatures.IsSignatoriesPhotoSignUnAuthorised(CustAcNo, pSignatoriesNo)
             oDatCustomerSignatures = Nothing
         Catch myError As Exception
-            Throw VSTLError(myError, "IsSignatoriesPhotoSignUnAuthorised", g_modName)
+            Throw LANVOVEXError(myError, "IsSignatoriesPhotoSignUnAuthorised", g_modName)
         End Try
     End Function
 

@@ -176,7 +176,7 @@ Public Class bCustomerSpouse
                 Status = IIf(IsDBNull(.Rows(0)("Status")), 0, .Rows(0)("Status"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -204,7 +204,7 @@ Public Class bCustomerSpouse
             dr("Authorised") = Authorised
             dr("Status") = Status
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -235,7 +235,7 @@ Public Class bCustomerSpouse
             End If
             ds = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByVal UpdateMode As EnumClass.DataUpdateEnum) As Boolean
@@ -294,7 +294,7 @@ Public Class bCustomerSpouse
 ErrHandler:
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
     Public Function GetListForAuthorisation(ByVal lgBranchId As Integer) As DataTable
@@ -320,7 +320,7 @@ ErrHandler:
                 GetListForAuthorisation = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthorisation", g_modName)
+            Throw LANVOVEXError(ex, "GetListForAuthorisation", g_modName)
         End Try
     End Function
 
@@ -351,7 +351,7 @@ ErrHandler:
                 PassReject = InsertUpdateRecord(DataUpdateEnum.conUpdate)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "PassReject", g_modName)
+            Throw LANVOVEXError(ex, "PassReject", g_modName)
         End Try
     End Function
 
@@ -360,7 +360,7 @@ ErrHandler:
             Dim ds As New dCustomerSpoues
             ChkExistRel = ds.ChkExistRel(CustNo, CustId, ReL)
         Catch ex As Exception
-            Throw VSTLError(ex, "ChkExistRel", g_modName)
+            Throw LANVOVEXError(ex, "ChkExistRel", g_modName)
         End Try
     End Function
 
@@ -370,7 +370,7 @@ ErrHandler:
             Dim ds As New dCustomerSpoues
             GetNextSpCode = ds.GetNextSpCode()
         Catch ex As Exception
-            Throw VSTLError(ex, "ChkExistRel", g_modName)
+            Throw LANVOVEXError(ex, "ChkExistRel", g_modName)
         End Try
     End Function
 End Class

@@ -14,7 +14,7 @@ Public Class bCustomerTypeControl
     Inherits BusinessCommon
 
     ''' <summary>
-    ''' Module name passed to VSTLError so that rethrown errors identify this class.
+    ''' Module name passed to LANVOVEXError so that rethrown errors identify this class.
     ''' </summary>
     Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bCustomerTypeControl"
 
@@ -206,7 +206,7 @@ Public Class bCustomerTypeControl
 
     ''' <summary>
     ''' Reads row 0 only, so rsMain must hold at least one row. An empty table or a value too large
-    ''' for the Short or Byte conversions raises an error, which is rethrown through VSTLError.
+    ''' for the Short or Byte conversions raises an error, which is rethrown through LANVOVEXError.
     ''' </summary>
     Private Sub FillProperties()
         Try
@@ -238,7 +238,7 @@ Public Class bCustomerTypeControl
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -277,7 +277,7 @@ Public Class bCustomerTypeControl
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -316,7 +316,7 @@ Public Class bCustomerTypeControl
             objData = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -374,7 +374,7 @@ Public Class bCustomerTypeControl
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -483,7 +483,7 @@ Public Class bCustomerTypeControl
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", g_modName)
+            Throw LANVOVEXError(ex, "RecordChanges", g_modName)
         End Try
     End Sub
     Public Function GetList(ByVal intBaseType As CustomerTypesEnum, ByVal pBranchCode As Integer) As DataTable
@@ -506,7 +506,7 @@ Public Class bCustomerTypeControl
             GetList = rsList
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         Finally
             ' Clearing the local reference does not affect the table already returned to the
             ' caller.
@@ -581,7 +581,7 @@ Public Class bCustomerTypeControl
 
             IsValid = True
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -610,7 +610,7 @@ Public Class bCustomerTypeControl
             IsDuplicateSeriesStartNo = blnDuplicate
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsDuplicateSeriesStartNo", g_modName)
+            Throw LANVOVEXError(ex, "IsDuplicateSeriesStartNo", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -628,7 +628,7 @@ Public Class bCustomerTypeControl
             objData = New dCustomerTypeControl
             DuplicateDescription = objData.DuplicateDescription(strDescr)
         Catch ex As Exception
-            Throw VSTLError(ex, "DuplicateDescription", g_modName)
+            Throw LANVOVEXError(ex, "DuplicateDescription", g_modName)
         End Try
     End Function
 
@@ -647,7 +647,7 @@ Public Class bCustomerTypeControl
 
             GetListForModify = rsList
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForModify", g_modName)
+            Throw LANVOVEXError(ex, "GetListForModify", g_modName)
         Finally
             objData = Nothing
             ' Clearing the local reference does not affect the table already returned to the

@@ -10,7 +10,7 @@ Imports Solroza.Banking.CBS.CBSData
 ''' ever read or written, so each instance stands for a single log entry.
 ''' </summary>
 Public Class bDDAsciiImpLog
-    Inherits Solroza.Banking.CBS.BusinessCommon
+    Inherits Solroza.Banking.CBS.CBSProc.BusinessCommon
 
 
     Private Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bDDAsciiImpLog"
@@ -149,7 +149,7 @@ Public Class bDDAsciiImpLog
             End With
         Catch ex As Exception
 
-            Throw VSTLError(ex, lstrFuncName, g_modName)
+            Throw LANVOVEXError(ex, lstrFuncName, g_modName)
         End Try
     End Sub
 
@@ -177,7 +177,7 @@ Public Class bDDAsciiImpLog
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, lstrFuncName, g_modName)
+            Throw LANVOVEXError(ex, lstrFuncName, g_modName)
         Finally
 
         End Try
@@ -207,7 +207,7 @@ Public Class bDDAsciiImpLog
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, lFuncName, g_modName)
+            Throw LANVOVEXError(ex, lFuncName, g_modName)
         End Try
     End Function
 
@@ -247,7 +247,7 @@ Public Class bDDAsciiImpLog
             End If
         Catch ex As Exception
 
-            Throw VSTLError(ex, lFuncName, g_modName)
+            Throw LANVOVEXError(ex, lFuncName, g_modName)
 
         End Try
     End Function

@@ -223,7 +223,7 @@ Public Class bDDPOBranchStock
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -258,7 +258,7 @@ Public Class bDDPOBranchStock
                 .Rows(0).Item("SeriesOver") = SeriesOver
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -283,7 +283,7 @@ Public Class bDDPOBranchStock
 
             obj = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -327,7 +327,7 @@ Public Class bDDPOBranchStock
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -409,7 +409,7 @@ Public Class bDDPOBranchStock
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
         End Try
     End Function
 
@@ -431,7 +431,7 @@ Public Class bDDPOBranchStock
             End If
             GetListForAuthorisation = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthorisation", g_modName)
+            Throw LANVOVEXError(ex, "GetListForAuthorisation", g_modName)
         End Try
     End Function
 
@@ -467,7 +467,7 @@ Public Class bDDPOBranchStock
 
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "PassReject", g_modName)
+            Throw LANVOVEXError(ex, "PassReject", g_modName)
 
 
         End Try
@@ -490,7 +490,7 @@ Public Class bDDPOBranchStock
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkAsStockReceived", g_modName)
+            Throw LANVOVEXError(ex, "MarkAsStockReceived", g_modName)
 
 
         End Try
@@ -511,7 +511,7 @@ Public Class bDDPOBranchStock
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToMarkReceived", g_modName)
+            Throw LANVOVEXError(ex, "GetListToMarkReceived", g_modName)
         End Try
     End Function
 
@@ -565,7 +565,7 @@ Public Class bDDPOBranchStock
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidWithHOStock", g_modName)
+            Throw LANVOVEXError(ex, "IsValidWithHOStock", g_modName)
         End Try
     End Function
 
@@ -582,7 +582,7 @@ Public Class bDDPOBranchStock
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetEndingNoForBr_Series", g_modName)
+            Throw LANVOVEXError(ex, "GetEndingNoForBr_Series", g_modName)
         End Try
     End Function
 

@@ -163,7 +163,7 @@ Public Class bDDPOStock
                 SeriesOver = IIf(IsDBNull(.Rows(0).Item("SeriesOver")), 0, .Rows(0).Item("SeriesOver"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -190,7 +190,7 @@ Public Class bDDPOStock
                 .Rows(0).Item("SeriesOver") = SeriesOver
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
 
     End Sub
@@ -214,7 +214,7 @@ Public Class bDDPOStock
             objData = Nothing
 
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecord", g_modName)
+            Throw LANVOVEXError(exp, "GetRecord", g_modName)
         End Try
 
 
@@ -253,7 +253,7 @@ Public Class bDDPOStock
 
             objData = Nothing
         Catch exp As Exception
-            Throw VSTLError(exp, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(exp, "InsertUpdateRecord", g_modName)
         End Try
 
     End Function
@@ -264,7 +264,7 @@ Public Class bDDPOStock
             Dim objData As New dDDPOStock
             GetListForAuthorisation = objData.GetListForAuthorisation(pDDPOInd, pBranchCode, pSpr)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetListForAuthorisation", g_modName)
+            Throw LANVOVEXError(exp, "GetListForAuthorisation", g_modName)
         End Try
 
     End Function
@@ -291,7 +291,7 @@ Public Class bDDPOStock
                 PassReject = Me.InsertUpdateRecord(EnumClass.DataUpdateEnum.EditMode)
             End If
         Catch exp As Exception
-            Throw VSTLError(exp, "PassReject", g_modName)
+            Throw LANVOVEXError(exp, "PassReject", g_modName)
         End Try
     End Function
 
@@ -345,7 +345,7 @@ Public Class bDDPOStock
             End If
 
         Catch exp As Exception
-            Throw VSTLError(exp, "IsValid", g_modName)
+            Throw LANVOVEXError(exp, "IsValid", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -364,7 +364,7 @@ Public Class bDDPOStock
             End If
             objData = Nothing
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecordBySeries_No", g_modName)
+            Throw LANVOVEXError(exp, "GetRecordBySeries_No", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -379,7 +379,7 @@ Public Class bDDPOStock
             objData = Nothing
             Return dt
         Catch exp As Exception
-            Throw VSTLError(exp, "GetValidSeriesList", g_modName)
+            Throw LANVOVEXError(exp, "GetValidSeriesList", g_modName)
         End Try
     End Function
 
@@ -392,7 +392,7 @@ Public Class bDDPOStock
             ' when it is nonzero.
             CheckDDSTock = CBool(objData.CheckDDStock(intDDPOInd, (blnChkFromHOStock), lgBranchId, strAlpha, lgInstrumentNo))
         Catch exp As Exception
-            Throw VSTLError(exp, "CheckDDSTock", g_modName)
+            Throw LANVOVEXError(exp, "CheckDDSTock", g_modName)
         End Try
     End Function
 End Class

@@ -11,7 +11,7 @@ Imports Solroza.Banking.CBS.CBSData
 ''' from the first row returned.
 ''' </summary>
 Public Class bDDPaid
-    Inherits Solroza.Banking.CBS.BusinessCommon
+    Inherits Solroza.Banking.CBS.CBSProc.BusinessCommon
 
     Private Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bDDPaid"
     'Public properties
@@ -122,7 +122,7 @@ Public Class bDDPaid
             End With
         Catch ex As Exception
 
-            Throw VSTLError(ex, lstrFuncName, g_modName)
+            Throw LANVOVEXError(ex, lstrFuncName, g_modName)
         End Try
     End Sub
 
@@ -149,7 +149,7 @@ Public Class bDDPaid
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, lstrFuncName, g_modName)
+            Throw LANVOVEXError(ex, lstrFuncName, g_modName)
         Finally
 
         End Try
@@ -178,7 +178,7 @@ Public Class bDDPaid
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, lFuncName, g_modName)
+            Throw LANVOVEXError(ex, lFuncName, g_modName)
         End Try
     End Function
 
@@ -212,7 +212,7 @@ Public Class bDDPaid
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, lFuncName, g_modName)
+            Throw LANVOVEXError(ex, lFuncName, g_modName)
 
         End Try
     End Function
@@ -239,7 +239,7 @@ Public Class bDDPaid
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, lFuncName, g_modName)
+            Throw LANVOVEXError(ex, lFuncName, g_modName)
         End Try
     End Function
 
@@ -266,7 +266,7 @@ Public Class bDDPaid
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, lFuncName, g_modName)
+            Throw LANVOVEXError(ex, lFuncName, g_modName)
         End Try
     End Function
 End Class

@@ -115,7 +115,7 @@ Public Class bDDStock
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -134,7 +134,7 @@ Public Class bDDStock
                 .Rows(0).Item("Year") = IIf(Year_Renamed = 0, System.DBNull.Value, Year_Renamed)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
 
     End Sub
@@ -157,7 +157,7 @@ Public Class bDDStock
             objData = Nothing
 
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecord", g_modName)
+            Throw LANVOVEXError(exp, "GetRecord", g_modName)
         End Try
 
 
@@ -192,7 +192,7 @@ Public Class bDDStock
             InsertUpdateRecord = objData.InsertUpdateRecord(rsMain)
             objData = Nothing
         Catch exp As Exception
-            Throw VSTLError(exp, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(exp, "InsertUpdateRecord", g_modName)
         End Try
 
     End Function

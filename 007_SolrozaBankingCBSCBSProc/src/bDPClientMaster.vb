@@ -982,7 +982,7 @@ Public Class bDPClientMaster
 
             FillProperties(rsMain.Rows(0))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -1324,7 +1324,7 @@ Public Class bDPClientMaster
             CustNo = IIf(dr.IsNull("CustNo") = True, 0, dr("CustNo"))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -1335,7 +1335,7 @@ Public Class bDPClientMaster
 
             FillRs(rsMain.Rows(0))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -1802,7 +1802,7 @@ Public Class bDPClientMaster
             dr("CustNo") = IIf(CustNo = 0, DBNull.Value, CustNo)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -1820,7 +1820,7 @@ Public Class bDPClientMaster
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -1839,7 +1839,7 @@ Public Class bDPClientMaster
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByClientId", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByClientId", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -1858,7 +1858,7 @@ Public Class bDPClientMaster
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByCustNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByCustNo", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -1877,7 +1877,7 @@ Public Class bDPClientMaster
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -1890,7 +1890,7 @@ Public Class bDPClientMaster
             objData = New dDPClientMaster
             blnExists = objData.RecordExists(DPID, ClientID)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
         Return blnExists
 
@@ -1925,7 +1925,7 @@ Public Class bDPClientMaster
             If InsertUpdateRecord Then FillProperties()
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -2009,7 +2009,7 @@ Public Class bDPClientMaster
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         End Try
     End Function
 
@@ -2762,7 +2762,7 @@ Public Class bDPClientMaster
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         Finally
             objChangeHistory = Nothing
             objOldData = Nothing
@@ -2845,7 +2845,7 @@ Public Class bDPClientMaster
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Pass", gModuleName)
+            Throw LANVOVEXError(ex, "Pass", gModuleName)
         Finally
             objData = Nothing
             objCorrection = Nothing
@@ -2950,7 +2950,7 @@ Public Class bDPClientMaster
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Reject", gModuleName)
+            Throw LANVOVEXError(ex, "Reject", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -2965,7 +2965,7 @@ Public Class bDPClientMaster
             Return lngAutoNo
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAutoNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetAutoNo", gModuleName)
         End Try
     End Function
 
@@ -2978,7 +2978,7 @@ Public Class bDPClientMaster
             Return Me.InsertUpdateRecord(DataUpdateEnum.daEdit)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CloseDPClientMaster", gModuleName)
+            Throw LANVOVEXError(ex, "CloseDPClientMaster", gModuleName)
         End Try
     End Function
 
@@ -2990,7 +2990,7 @@ Public Class bDPClientMaster
             objData = New dDPClientMaster
             blnSuccess = objData.GetDPIDClienID(AutoNo, DPID, ClientID)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDPIDClienID", gModuleName)
+            Throw LANVOVEXError(ex, "GetDPIDClienID", gModuleName)
         End Try
         Return blnSuccess
 
@@ -3003,7 +3003,7 @@ Public Class bDPClientMaster
             objData = New dDPClientMaster
             GetUnAuthorisedEntryList = objData.GetUnAuthorisedEntryList(pBranchCode, pSpr)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedEntryList", gModuleName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedEntryList", gModuleName)
         End Try
     End Function
 
@@ -3014,7 +3014,7 @@ Public Class bDPClientMaster
             objData = New dDPClientMaster
             GetUnAuthorisedCloseList = objData.GetUnAuthorisedCloseList(pBranchCode, pSpr)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedCloseList", gModuleName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedCloseList", gModuleName)
         End Try
     End Function
 
@@ -3025,7 +3025,7 @@ Public Class bDPClientMaster
             objData = New dDPClientMaster
             GetUnAuthorisedCorrectionList = objData.GetUnAuthorisedCorrectionList(pBranchCode, pSpr)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedCorrectionList", gModuleName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedCorrectionList", gModuleName)
         End Try
     End Function
 
@@ -3085,7 +3085,7 @@ Public Class bDPClientMaster
             blnSuccess = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetStatasticCodesDesc", gModuleName)
+            Throw LANVOVEXError(ex, "GetStatasticCodesDesc", gModuleName)
         Finally
             objStatistic = Nothing
             objDocMaster = Nothing
@@ -3104,7 +3104,7 @@ Public Class bDPClientMaster
             blnSuccess = Me.GetStatasticCodesDesc()
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOtherDetails", gModuleName)
+            Throw LANVOVEXError(ex, "GetOtherDetails", gModuleName)
         End Try
         Return blnSuccess
     End Function
@@ -3115,7 +3115,7 @@ Public Class bDPClientMaster
         Try
             table = (New dDPClientMaster).GetClientList(DPID)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetClientList", gModuleName)
+            Throw LANVOVEXError(ex, "GetClientList", gModuleName)
         End Try
         Return table
     End Function
@@ -3127,7 +3127,7 @@ Public Class bDPClientMaster
             objData = New dDPClientMaster
             blnExists = objData.CustRecordExists(DPID, ClientID)
         Catch ex As Exception
-            Throw VSTLError(ex, "CustRecordExists", gModuleName)
+            Throw LANVOVEXError(ex, "CustRecordExists", gModuleName)
         End Try
         Return blnExists
     End Function

@@ -13,7 +13,7 @@ Public Class bDPGRepaymentSchd
        Inherits BusinessCommon
 
        ''' <summary>
-       ''' Passed with the method name to VSTLError in every Catch block of this class.
+       ''' Passed with the method name to LANVOVEXError in every Catch block of this class.
        ''' </summary>
        Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bDPGRepaymentSchd"
 	Private mvarAuto As Integer ' Local copy
@@ -141,7 +141,7 @@ Public Class bDPGRepaymentSchd
 			End With
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "FillProperties", g_modName)
+			Throw LANVOVEXError(ex, "FillProperties", g_modName)
 		End Try
 	End Sub
 
@@ -167,7 +167,7 @@ Public Class bDPGRepaymentSchd
 			End With
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "FillRs", g_modName)
+			Throw LANVOVEXError(ex, "FillRs", g_modName)
 		End Try
 	End Sub
 
@@ -190,7 +190,7 @@ Public Class bDPGRepaymentSchd
 			lData = Nothing
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetRecord", g_modName)
+			Throw LANVOVEXError(ex, "GetRecord", g_modName)
 		End Try
 	End Function
 
@@ -214,7 +214,7 @@ Public Class bDPGRepaymentSchd
 			Return bResult
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+			Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
 		End Try
 	End Function
 End Class

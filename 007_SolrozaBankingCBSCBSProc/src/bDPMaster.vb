@@ -141,7 +141,7 @@ Public Class bDPMaster
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -165,7 +165,7 @@ Public Class bDPMaster
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -187,7 +187,7 @@ Public Class bDPMaster
             Return r_rsTemp
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             ' Clearing r_rsTemp here does not affect the caller, because the return value is
             ' taken before Finally runs.
@@ -217,7 +217,7 @@ Public Class bDPMaster
             lData = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -254,14 +254,14 @@ Public Class bDPMaster
             Return bResult
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
 
     ''' <summary>
     ''' Returns the value the data layer gives for this agent ID; any error is passed on through
-    ''' VSTLError.
+    ''' LANVOVEXError.
     ''' </summary>
     Public Function GetLastNo(ByVal pDPID As String) As Integer
         Dim lData As dDPMaster
@@ -272,7 +272,7 @@ Public Class bDPMaster
             GetLastNo = lData.GetLastNo(pDPID)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLastNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetLastNo", gModuleName)
         End Try
     End Function
 End Class

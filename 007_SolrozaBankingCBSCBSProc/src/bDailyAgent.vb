@@ -284,7 +284,7 @@ Public Class bDailyAgent
                 CommSubPatternNoForLien = CStr(IIf(IsDBNull(.Rows(0).Item("CommSubPatternNoForLien")), "", .Rows(0).Item("CommSubPatternNoForLien")))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
     Private Sub FillRs()
@@ -321,7 +321,7 @@ Public Class bDailyAgent
                 .Rows(0).Item("CommSubPatternNoForLien") = IIf(CommSubPatternNoForLien = "", DBNull.Value, CommSubPatternNoForLien)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         Finally
             lclsFunc = Nothing
         End Try
@@ -372,7 +372,7 @@ Public Class bDailyAgent
             End If
             GetRecord = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             lclsDataList = Nothing
         End Try
@@ -403,7 +403,7 @@ Public Class bDailyAgent
             Return lclsDataList.InsertUpdateRecord(rsMain)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
 
         Finally
             lclsDataList = Nothing
@@ -416,7 +416,7 @@ Public Class bDailyAgent
             GetList = lclsDataList.GetList(pBranchCode, pGetCondition)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         End Try
     End Function
 
@@ -513,7 +513,7 @@ Public Class bDailyAgent
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
         Finally
             objAcc = Nothing
             lclsDailyAgent = Nothing
@@ -526,7 +526,7 @@ Public Class bDailyAgent
             Dim lclsDataList As New dDailyAgent
             GetUnAuthorisedList = lclsDataList.GetUnAuthorisedList(pBranchCode, pGetCondition, pSpr)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedList", g_modName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedList", g_modName)
         End Try
     End Function
 
@@ -570,7 +570,7 @@ Public Class bDailyAgent
             lclsDailyAgent = Nothing
             mvarIsForPassReject = False
         Catch ex As Exception
-            Throw VSTLError(ex, "PassReject", g_modName)
+            Throw LANVOVEXError(ex, "PassReject", g_modName)
         End Try
     End Function
 
@@ -690,7 +690,7 @@ Public Class bDailyAgent
 
             objRunningNumber = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "StoreToHistory", g_modName)
+            Throw LANVOVEXError(ex, "StoreToHistory", g_modName)
         End Try
     End Function
 
@@ -720,7 +720,7 @@ Public Class bDailyAgent
             lclsDailyAgent = Nothing
             rsTemp = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "RestoreOldValuesOnReject", g_modName)
+            Throw LANVOVEXError(ex, "RestoreOldValuesOnReject", g_modName)
         End Try
     End Function
 
@@ -729,7 +729,7 @@ Public Class bDailyAgent
         Try
             AutoNo = Agent.GetAutoNo(branchcode)
         Catch ex As Exception
-            Throw VSTLError(ex, "AutoNo", g_modName)
+            Throw LANVOVEXError(ex, "AutoNo", g_modName)
         Finally
             Agent = Nothing
         End Try
@@ -743,7 +743,7 @@ Public Class bDailyAgent
             GetGridList = dt
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetGridList", g_modName)
+            Throw LANVOVEXError(ex, "GetGridList", g_modName)
         Finally
             dt = Nothing
             Agent = Nothing
@@ -754,7 +754,7 @@ Public Class bDailyAgent
         Try
             GetOnlyAccName = lclsDailyAgent.GetOnlyAccName(pAccountNumber)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOnlyName", g_modName)
+            Throw LANVOVEXError(ex, "GetOnlyName", g_modName)
         Finally
             lclsDailyAgent = Nothing
         End Try
@@ -764,7 +764,7 @@ Public Class bDailyAgent
         Try
             GetOnlyAccNameFD = lclsDailyAgent.GetOnlyAccNameFD(pAccountNumber)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOnlyName", g_modName)
+            Throw LANVOVEXError(ex, "GetOnlyName", g_modName)
         Finally
             lclsDailyAgent = Nothing
         End Try
@@ -774,7 +774,7 @@ Public Class bDailyAgent
         Try
             GetOnlyAccNameComm = lclsDailyAgent.GetOnlyAccNameComm(pAccountNumber)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOnlyName", g_modName)
+            Throw LANVOVEXError(ex, "GetOnlyName", g_modName)
         Finally
             lclsDailyAgent = Nothing
         End Try
@@ -786,7 +786,7 @@ Public Class bDailyAgent
             GetListMergeCodeName = lclsDataList.GetListMergeCodeName(pBranchCode, pGetCondition)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListMergeCodeName", g_modName)
+            Throw LANVOVEXError(ex, "GetListMergeCodeName", g_modName)
         End Try
     End Function
     Public Function IsLoginIdExists(ByVal pBranchCode As Integer, ByVal pAgentCode As Integer, ByVal pLoginId As String) As Boolean
@@ -794,7 +794,7 @@ Public Class bDailyAgent
             Dim dData As New dDailyAgent
             Return dData.IsLoginIdExists(pBranchCode, pAgentCode, pLoginId)
         Catch ex As Exception
-            Throw VSTLError(ex, "IsLoginIdExists", g_modName)
+            Throw LANVOVEXError(ex, "IsLoginIdExists", g_modName)
         End Try
     End Function
     Public Function GetRecordByLoginId(ByVal pLoginId As String, ByVal pPassword As String) As Boolean
@@ -819,7 +819,7 @@ Public Class bDailyAgent
             End If
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByLoginId", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordByLoginId", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -838,7 +838,7 @@ Public Class bDailyAgent
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAgentDetail", g_modName)
+            Throw LANVOVEXError(ex, "GetAgentDetail", g_modName)
         Finally
             If ldt IsNot Nothing Then
                 ldt.Rows.Clear()
@@ -853,7 +853,7 @@ Public Class bDailyAgent
             Dim objData = New dDailyAgent
             Return objData.GetAllAgent
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAllAgent", g_modName)
+            Throw LANVOVEXError(ex, "GetAllAgent", g_modName)
         End Try
     End Function
 

@@ -12,7 +12,7 @@ Imports Solroza.Banking.CBS.CBSData
 Public Class bDailyDepositControl
     Inherits BusinessCommon
     ''' <summary>
-    ''' Passed to VSTLError so that wrapped exceptions name this class.
+    ''' Passed to LANVOVEXError so that wrapped exceptions name this class.
     ''' </summary>
     Private Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bDailyDepositControl"
 
@@ -295,7 +295,7 @@ Public Class bDailyDepositControl
                 mvarOperator = IIf(IsDBNull(.Rows(0)("operator")), 0, .Rows(0)("operator"))
                 Supervisor = IIf(IsDBNull(.Rows(0)("supervisor")), 0, .Rows(0)("supervisor"))
                 ' Status is a Byte, so any stored value outside 0 to 255 (for example 300)
-                ' overflows here. The error is rethrown through VSTLError.
+                ' overflows here. The error is rethrown through LANVOVEXError.
                 Status = IIf(IsDBNull(.Rows(0)("Status")), 0, .Rows(0)("Status"))
                 DefaultCustType = IIf(IsDBNull(.Rows(0)("DefaultCustType")), 0, .Rows(0)("DefaultCustType"))
 
@@ -317,7 +317,7 @@ Public Class bDailyDepositControl
             End With
 
         Catch excp As Exception
-            Throw VSTLError(excp, "FillProperties", g_modName)
+            Throw LANVOVEXError(excp, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -359,7 +359,7 @@ Public Class bDailyDepositControl
             End With
 
         Catch excp As Exception
-            Throw VSTLError(excp, "FillRs", g_modName)
+            Throw LANVOVEXError(excp, "FillRs", g_modName)
         End Try
 
     End Sub
@@ -418,7 +418,7 @@ Public Class bDailyDepositControl
             DATA = Nothing
 
         Catch excp As Exception
-            Throw VSTLError(excp, "GetRecord", g_modName)
+            Throw LANVOVEXError(excp, "GetRecord", g_modName)
         End Try
 
     End Function
@@ -463,7 +463,7 @@ Public Class bDailyDepositControl
             End Select
             DATA = Nothing
         Catch excp As Exception
-            Throw VSTLError(excp, "GetRecordByCurrencyCode", g_modName)
+            Throw LANVOVEXError(excp, "GetRecordByCurrencyCode", g_modName)
         End Try
 
     End Function
@@ -509,7 +509,7 @@ Public Class bDailyDepositControl
             DATA = Nothing
 
         Catch excp As Exception
-            Throw VSTLError(excp, "GetRecordByAccountType", g_modName)
+            Throw LANVOVEXError(excp, "GetRecordByAccountType", g_modName)
         End Try
 
 
@@ -559,7 +559,7 @@ Public Class bDailyDepositControl
 
             Return InsertUpdateRecord
         Catch excp As Exception
-            Throw VSTLError(excp, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(excp, "InsertUpdateRecord", g_modName)
         End Try
 
     End Function
@@ -619,7 +619,7 @@ Public Class bDailyDepositControl
             '---If above code reaches here then control returns true since default value is set to true
             Return IsValid
         Catch excp As Exception
-            Throw VSTLError(excp, "IsValid", g_modName)
+            Throw LANVOVEXError(excp, "IsValid", g_modName)
         End Try
 
 
@@ -632,7 +632,7 @@ Public Class bDailyDepositControl
             DATA = New dDailyDepositControl
             GetList = DATA.GetList()
         Catch excp As Exception
-            Throw VSTLError(excp, "GetList", g_modName)
+            Throw LANVOVEXError(excp, "GetList", g_modName)
         End Try
 
     End Function
@@ -644,7 +644,7 @@ Public Class bDailyDepositControl
             DATA = New dDailyDepositControl
             GetUnAuthorisedList = DATA.GetUnAuthorisedList()
         Catch excp As Exception
-            Throw VSTLError(excp, "GetUnAuthorisedList", g_modName)
+            Throw LANVOVEXError(excp, "GetUnAuthorisedList", g_modName)
         End Try
 
 
@@ -669,7 +669,7 @@ Public Class bDailyDepositControl
                 Exit Function
             End If
         Catch excp As Exception
-            Throw VSTLError(excp, "PassReject", g_modName)
+            Throw LANVOVEXError(excp, "PassReject", g_modName)
         End Try
 
     End Function
@@ -715,7 +715,7 @@ Public Class bDailyDepositControl
             End With
 
         Catch excp As Exception
-            Throw VSTLError(excp, "StoreToHistory", g_modName)
+            Throw LANVOVEXError(excp, "StoreToHistory", g_modName)
         End Try
 
     End Function

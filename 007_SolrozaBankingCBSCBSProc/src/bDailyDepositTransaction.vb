@@ -240,7 +240,7 @@ Public Class bDailyDepositTransaction
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -266,7 +266,7 @@ Public Class bDailyDepositTransaction
                 .Rows(0)("Authorised") = IIf(Authorised = 0, DBNull.Value, Authorised)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -290,7 +290,7 @@ Public Class bDailyDepositTransaction
             lobjAccess = Nothing
             Return False
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -326,7 +326,7 @@ Public Class bDailyDepositTransaction
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -334,7 +334,7 @@ Public Class bDailyDepositTransaction
         Dim strFields, strValues As String
         Try
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
         End Try
     End Function
 
@@ -344,7 +344,7 @@ Public Class bDailyDepositTransaction
             lObjDdTrn = New dDailyDepositTransaction
             GetDistributionListForAgent = lObjDdTrn.GetDistributionListForAgent(pAgentCode, pTrnDate, pDepAcNo, pBranchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDistributionListForAgent", g_modName)
+            Throw LANVOVEXError(ex, "GetDistributionListForAgent", g_modName)
         End Try
     End Function
     Public Function GetDistributionListForAgentNew(ByVal pAgentCode As Integer, ByVal pTrnDate As Date, Optional ByVal pDepAcNo As Double = 0, Optional ByVal pBranchCode As Integer = 0) As DataTable
@@ -353,7 +353,7 @@ Public Class bDailyDepositTransaction
             lObjDdTrn = New dDailyDepositTransaction
             GetDistributionListForAgentNew = lObjDdTrn.GetDistributionListForAgentNew(pAgentCode, pTrnDate, pDepAcNo, pBranchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDistributionListForAgent", g_modName)
+            Throw LANVOVEXError(ex, "GetDistributionListForAgent", g_modName)
         End Try
     End Function
 
@@ -363,7 +363,7 @@ Public Class bDailyDepositTransaction
             lObjDdTrn = New dDailyDepositTransaction
             CheckDuplicateDDInsallment = lObjDdTrn.CheckDuplicateDDInsallment(pAgentCode, pTrnDate, pDepAcNo, pBranchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDistributionListForAgent", g_modName)
+            Throw LANVOVEXError(ex, "GetDistributionListForAgent", g_modName)
         End Try
     End Function
 
@@ -431,7 +431,7 @@ Public Class bDailyDepositTransaction
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateForDistribuion", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateForDistribuion", g_modName)
         End Try
     End Function
 
@@ -441,7 +441,7 @@ Public Class bDailyDepositTransaction
             lObjDepmast = New dDailyDepositTransaction
             GetList = lObjDepmast.GetList(pAgentCode, pEntryDate, pBranchCode, pGetListCondition, mFromTrnAutho)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         End Try
     End Function
 
@@ -451,7 +451,7 @@ Public Class bDailyDepositTransaction
             lObjDepmast = New dDailyDepositTransaction
             GetListForUnCreditedAcNo = lObjDepmast.GetListForUnCreditedAcNo(pAgentCode, pEntryDate, pBranchCode, pRetFieldList)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForUnCreditedAcNo", g_modName)
+            Throw LANVOVEXError(ex, "GetListForUnCreditedAcNo", g_modName)
         End Try
     End Function
 
@@ -461,7 +461,7 @@ Public Class bDailyDepositTransaction
             lObjDept = New dDailyDepositTransaction
             GetListGroupedByAgentDate = lObjDept.GetListGroupedByAgentDate(pFromAgentCode, pToAgentCode, pEntryDate, pBranchCode, pGetListCondition, pRetFieldList)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListGroupedByAgentDate", g_modName)
+            Throw LANVOVEXError(ex, "GetListGroupedByAgentDate", g_modName)
         End Try
     End Function
 
@@ -517,7 +517,7 @@ Public Class bDailyDepositTransaction
 			End If
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "PassReject", g_modName)
+			Throw LANVOVEXError(ex, "PassReject", g_modName)
 		End Try
 	End Function
 
@@ -817,7 +817,7 @@ Public Class bDailyDepositTransaction
 				Return True
 			End Using
 		Catch ex As Exception
-			Throw VSTLError(ex, "GenerateEntry", g_modName)
+			Throw LANVOVEXError(ex, "GenerateEntry", g_modName)
 		Finally
 		End Try
 	End Function
@@ -1053,7 +1053,7 @@ Public Class bDailyDepositTransaction
 				Next
 			End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "GenerateFIEntry", g_modName)
+			Throw LANVOVEXError(ex, "GenerateFIEntry", g_modName)
 		Finally
 		End Try
 	End Function
@@ -1160,7 +1160,7 @@ Public Class bDailyDepositTransaction
 			End With
 			Return lblnPass
 		Catch ex As Exception
-			Throw VSTLError(ex, "PostInDaily", g_modName)
+			Throw LANVOVEXError(ex, "PostInDaily", g_modName)
 		End Try
 	End Function
 
@@ -1196,7 +1196,7 @@ Public Class bDailyDepositTransaction
 					End If
 					.VoucherTakenFrom = ModuleTypesEnum.enmDDFI
 					' CShort throws OverflowException for a pAgentTranId outside -32,768 to
-					' 32,767, and the exception is rethrown through VSTLError.
+					' 32,767, and the exception is rethrown through LANVOVEXError.
 					.ChannelID = CShort(pAgentTranId)
 					.CashierAuto = CInt(pAgentId)
 					.TokenID = pDeviceId
@@ -1260,7 +1260,7 @@ Public Class bDailyDepositTransaction
 			End With
 			Return lblnPass
 		Catch ex As Exception
-			Throw VSTLError(ex, "FIPostInDaily", g_modName)
+			Throw LANVOVEXError(ex, "FIPostInDaily", g_modName)
 		End Try
 	End Function
 
@@ -1317,7 +1317,7 @@ Public Class bDailyDepositTransaction
 			End With
 			Return lblnPass
 		Catch ex As Exception
-			Throw VSTLError(ex, "PostCommInDaily", g_modName)
+			Throw LANVOVEXError(ex, "PostCommInDaily", g_modName)
 		End Try
 	End Function
 
@@ -1356,7 +1356,7 @@ Public Class bDailyDepositTransaction
 				End If
 			End With
 		Catch ex As Exception
-			Throw VSTLError(ex, "PostTDSVouchers", g_modName)
+			Throw LANVOVEXError(ex, "PostTDSVouchers", g_modName)
 		End Try
 	End Function
 
@@ -1401,7 +1401,7 @@ Public Class bDailyDepositTransaction
 			End With
 			Return lblnPass
 		Catch ex As Exception
-			Throw VSTLError(ex, "PostCommForSecurityDepAcno", g_modName)
+			Throw LANVOVEXError(ex, "PostCommForSecurityDepAcno", g_modName)
 		End Try
 	End Function
 
@@ -1466,7 +1466,7 @@ Public Class bDailyDepositTransaction
 				End If
 			Next lngCounter
 		Catch ex As Exception
-			Throw VSTLError(ex, "IsValidForEntryGeneration", g_modName)
+			Throw LANVOVEXError(ex, "IsValidForEntryGeneration", g_modName)
 		Finally
 		End Try
 
@@ -1522,7 +1522,7 @@ Public Class bDailyDepositTransaction
 			Next lngCounter
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "IsValidForDistribution", g_modName)
+			Throw LANVOVEXError(ex, "IsValidForDistribution", g_modName)
 		End Try
 	End Function
 
@@ -1550,7 +1550,7 @@ Public Class bDailyDepositTransaction
 
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetDistributedAmountByOtherAgents", g_modName)
+			Throw LANVOVEXError(ex, "GetDistributedAmountByOtherAgents", g_modName)
 		End Try
 	End Function
 	''' <summary>
@@ -1575,7 +1575,7 @@ Public Class bDailyDepositTransaction
 			mDayAgent = Nothing
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetClearBalInCollAc", g_modName)
+			Throw LANVOVEXError(ex, "GetClearBalInCollAc", g_modName)
 		End Try
 	End Function
 
@@ -1693,7 +1693,7 @@ Public Class bDailyDepositTransaction
 
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetListForAgentCommission", g_modName)
+			Throw LANVOVEXError(ex, "GetListForAgentCommission", g_modName)
 		Finally
 		End Try
 	End Function
@@ -1784,7 +1784,7 @@ Public Class bDailyDepositTransaction
 			End If
 			Return lcurAmount
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetCommissionForKUCB", g_modName)
+			Throw LANVOVEXError(ex, "GetCommissionForKUCB", g_modName)
 		Finally
 			dtStartCalcDate = Nothing
 			dtEndCalcDate = Nothing
@@ -1827,7 +1827,7 @@ Public Class bDailyDepositTransaction
 			End If
 			Return blnGenComm
 		Catch ex As Exception
-			Throw VSTLError(ex, "GenerateCommVoucher", g_modName)
+			Throw LANVOVEXError(ex, "GenerateCommVoucher", g_modName)
 		End Try
 	End Function
 
@@ -2055,7 +2055,7 @@ Public Class bDailyDepositTransaction
 
 			Return blnTranCompleted
 		Catch ex As Exception
-			Throw VSTLError(ex, "GenerateCommissionVoucher", g_modName)
+			Throw LANVOVEXError(ex, "GenerateCommissionVoucher", g_modName)
 		End Try
 	End Function
 
@@ -2075,7 +2075,7 @@ Public Class bDailyDepositTransaction
 			End If
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "MarkDailyDepTrnAsCommGen", g_modName)
+			Throw LANVOVEXError(ex, "MarkDailyDepTrnAsCommGen", g_modName)
 		End Try
 	End Function
 
@@ -2105,7 +2105,7 @@ Public Class bDailyDepositTransaction
 			Next
 			UpdateDepositMaster = True
 		Catch ex As Exception
-			Throw VSTLError(ex, "UpdateDepositMaster", g_modName)
+			Throw LANVOVEXError(ex, "UpdateDepositMaster", g_modName)
 
 		End Try
 
@@ -2126,7 +2126,7 @@ Public Class bDailyDepositTransaction
 			End With
 			Return True
 		Catch ex As Exception
-			Throw VSTLError(ex, "UpdateDailyAgent", g_modName)
+			Throw LANVOVEXError(ex, "UpdateDailyAgent", g_modName)
 		End Try
 	End Function
 
@@ -2149,7 +2149,7 @@ Public Class bDailyDepositTransaction
 			If blnCreated Then mDayAgent = Nothing
 			Return True
 		Catch ex As Exception
-			Throw VSTLError(ex, "UpdateDailyAgentEntryDate", g_modName)
+			Throw LANVOVEXError(ex, "UpdateDailyAgentEntryDate", g_modName)
 		End Try
 	End Function
 
@@ -2305,7 +2305,7 @@ Public Class bDailyDepositTransaction
 				End With
 			End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "ReverseCommOnPremature", g_modName)
+			Throw LANVOVEXError(ex, "ReverseCommOnPremature", g_modName)
 		Finally
 			objDailyDepCtrl = Nothing
 			objDailyAgent = Nothing
@@ -2332,7 +2332,7 @@ Public Class bDailyDepositTransaction
 				Return lDTTmp
 			End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetPendingEntriesOfComm", g_modName)
+			Throw LANVOVEXError(ex, "GetPendingEntriesOfComm", g_modName)
 		End Try
 	End Function
 
@@ -2372,7 +2372,7 @@ Public Class bDailyDepositTransaction
 			End If
 
 		Catch ex As System.Exception
-			Throw VSTLError(ex, "InsertFromPDAAsAuthorised", g_modName)
+			Throw LANVOVEXError(ex, "InsertFromPDAAsAuthorised", g_modName)
 		Finally
 		End Try
 	End Function
@@ -2388,7 +2388,7 @@ Public Class bDailyDepositTransaction
 			GetListForAgentNdate = lDTTmp
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetListForAgentNdate", g_modName)
+			Throw LANVOVEXError(ex, "GetListForAgentNdate", g_modName)
 		End Try
 	End Function
 
@@ -2400,7 +2400,7 @@ Public Class bDailyDepositTransaction
 			GetNextAcNoForAgCode = lobjdepmaster.GetNextAcNoForAgCode(pAgCode, pBrCode, pAcType)
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetNextAcNoForAgCode", g_modName)
+			Throw LANVOVEXError(ex, "GetNextAcNoForAgCode", g_modName)
 		End Try
 
 	End Function
@@ -2417,7 +2417,7 @@ Public Class bDailyDepositTransaction
 			GetListByAgentCode = lDTTmp
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetListByAgentCode", g_modName)
+			Throw LANVOVEXError(ex, "GetListByAgentCode", g_modName)
 		End Try
 	End Function
 
@@ -2436,7 +2436,7 @@ Public Class bDailyDepositTransaction
 				Return lDTTmp
 			End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetPendingEntriesForAcNo", g_modName)
+			Throw LANVOVEXError(ex, "GetPendingEntriesForAcNo", g_modName)
 		Finally
 			lObjDDTrn = Nothing
 			lDTTmp = Nothing
@@ -2451,7 +2451,7 @@ Public Class bDailyDepositTransaction
 
 			lobjddtrn = Nothing
 		Catch ex As Exception
-			Throw VSTLError(ex, "DeleteEntriesBeforeUpdateData", g_modName)
+			Throw LANVOVEXError(ex, "DeleteEntriesBeforeUpdateData", g_modName)
 		End Try
 	End Function
 
@@ -2537,7 +2537,7 @@ Public Class bDailyDepositTransaction
 			End If
 			Return lcurAmount
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetCommissionForKUCB")
+			Throw LANVOVEXError(ex, "GetCommissionForKUCB")
 		Finally
 			dtStartCalcDate = Nothing
 			dtEndCalcDate = Nothing
@@ -2589,7 +2589,7 @@ Public Class bDailyDepositTransaction
 
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetListForAgentCommissionKUCB", g_modName)
+			Throw LANVOVEXError(ex, "GetListForAgentCommissionKUCB", g_modName)
 		Finally
 		End Try
 	End Function
@@ -2748,7 +2748,7 @@ Public Class bDailyDepositTransaction
 
 			Return blnTranCompleted
 		Catch ex As Exception
-			Throw VSTLError(ex, "GenerateCommissionVoucherKUCB", g_modName)
+			Throw LANVOVEXError(ex, "GenerateCommissionVoucherKUCB", g_modName)
 		End Try
 	End Function
 	''' <summary>
@@ -2873,7 +2873,7 @@ Public Class bDailyDepositTransaction
 			End With
 			Return lblnPass
 		Catch ex As Exception
-			Throw VSTLError(ex, "PostCommInDailyKUCB", g_modName)
+			Throw LANVOVEXError(ex, "PostCommInDailyKUCB", g_modName)
 		End Try
 	End Function
 

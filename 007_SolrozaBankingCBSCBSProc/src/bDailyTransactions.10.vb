@@ -178,7 +178,7 @@ Partial Public Class bDailyTransactions
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidChequeNumber", g_modName)
+            Throw LANVOVEXError(ex, "IsValidChequeNumber", g_modName)
         Finally
             ' dt stays Nothing when the method exits before any list is read, so it is checked
             ' before disposal.
@@ -348,7 +348,7 @@ Partial Public Class bDailyTransactions
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidCredits", g_modName)
+            Throw LANVOVEXError(ex, "IsValidCredits", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -432,7 +432,7 @@ Partial Public Class bDailyTransactions
             End With
             odbBankParameters = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidForGovt", g_modName)
+            Throw LANVOVEXError(ex, "IsValidForGovt", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -454,7 +454,7 @@ Partial Public Class bDailyTransactions
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidForUtility", g_modName)
+            Throw LANVOVEXError(ex, "IsValidForUtility", g_modName)
 
         End Try
     End Function

@@ -143,7 +143,7 @@ Partial Public Class bDailyTransactions
                End If
 
            Catch ex As Exception
-               Throw VSTLError(ex, "IsValidPayOrderPayment", g_modName)
+               Throw LANVOVEXError(ex, "IsValidPayOrderPayment", g_modName)
            Finally
                objPayOrderTrn = Nothing
                objRemitMstr = Nothing
@@ -178,7 +178,7 @@ Partial Public Class bDailyTransactions
 
 EndIsValidForOthPay:
            Catch ex As Exception
-               Throw VSTLError(ex, "IsValidForOthPay", g_modName)
+               Throw LANVOVEXError(ex, "IsValidForOthPay", g_modName)
            Finally
                objOthPayGLPL = Nothing
            End Try
@@ -208,7 +208,7 @@ EndIsValidForOthPay:
                    End If
                End If
            Catch ex As Exception
-               Throw VSTLError(ex, "UpdateThirdPartyProdTrans", g_modName)
+               Throw LANVOVEXError(ex, "UpdateThirdPartyProdTrans", g_modName)
            End Try
 
        End Function
@@ -345,7 +345,7 @@ EndIsValidForOthPay:
                        End With
                End Select
            Catch ex As Exception
-               Throw VSTLError(ex, "CheckAndGenerateTODEntry", g_modName)
+               Throw LANVOVEXError(ex, "CheckAndGenerateTODEntry", g_modName)
            End Try
        End Function
        Private Sub UpdateDebitCash(ByRef UpdateMode As DataUpdateEnum)
@@ -384,7 +384,7 @@ EndIsValidForOthPay:
                objToken = Nothing
 
            Catch ex As Exception
-               Throw VSTLError(ex, "UpdateDebitCash", g_modName)
+               Throw LANVOVEXError(ex, "UpdateDebitCash", g_modName)
            End Try
        End Sub
 	
@@ -418,7 +418,7 @@ EndIsValidForOthPay:
                    End If
                End If
 		Catch ex As Exception
-               Throw VSTLError(ex, "UpdateCreditClearing", g_modName)
+               Throw LANVOVEXError(ex, "UpdateCreditClearing", g_modName)
 		End Try
        End Sub
 
@@ -480,7 +480,7 @@ EndIsValidForOthPay:
                    End If
                End If
            Catch ex As Exception
-               Throw VSTLError(ex, "UpdateDebitClearing", g_modName)
+               Throw LANVOVEXError(ex, "UpdateDebitClearing", g_modName)
            End Try
        End Sub
    End Class

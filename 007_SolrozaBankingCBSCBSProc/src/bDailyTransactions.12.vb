@@ -1,5 +1,5 @@
 Imports System.Data.SqlClient
-Imports Solroza.Banking.CBS.BusinessCommon
+Imports Solroza.Banking.CBS.CBSProc.BusinessCommon
 Imports Solroza.Banking.CBS.CBSData
 Imports Solroza.Banking.CBS.Enums
 
@@ -261,7 +261,7 @@ Partial Public Class bDailyTransactions
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateRemitDetails", g_modName)
+            Throw LANVOVEXError(ex, "UpdateRemitDetails", g_modName)
         End Try
     End Sub
     Private Sub UpdateOthPayDetails(ByRef UpdateMode As EnumClass.DataUpdateEnum)
@@ -344,7 +344,7 @@ Partial Public Class bDailyTransactions
             ObjOthPayGLPLMaster = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateOthPayDetails", g_modName)
+            Throw LANVOVEXError(ex, "UpdateOthPayDetails", g_modName)
         End Try
     End Sub
     Private Sub UpdateGovtDetails(ByRef UpdateMode As EnumClass.DataUpdateEnum)
@@ -398,7 +398,7 @@ Partial Public Class bDailyTransactions
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateGovtDetails", g_modName)
+            Throw LANVOVEXError(ex, "UpdateGovtDetails", g_modName)
         End Try
     End Sub
     Private Sub UpdateHOTransactions(ByRef UpdateMode As EnumClass.DataUpdateEnum)
@@ -428,7 +428,7 @@ Partial Public Class bDailyTransactions
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateHOTransactions", g_modName)
+            Throw LANVOVEXError(ex, "UpdateHOTransactions", g_modName)
         End Try
     End Sub
     Private Sub UpdateMTTT_Transactions(ByRef UpdateMode As EnumClass.DataUpdateEnum)
@@ -469,7 +469,7 @@ Partial Public Class bDailyTransactions
                 End With
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateMTTT_Transactions", g_modName)
+            Throw LANVOVEXError(ex, "UpdateMTTT_Transactions", g_modName)
         End Try
     End Sub
     Private Sub UpdateUtilityDetails(ByRef UpdateMode As EnumClass.DataUpdateEnum)
@@ -524,7 +524,7 @@ Partial Public Class bDailyTransactions
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateUtilityDetails", g_modName)
+            Throw LANVOVEXError(ex, "UpdateUtilityDetails", g_modName)
         End Try
     End Sub
 
@@ -572,7 +572,7 @@ Partial Public Class bDailyTransactions
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateUtilityPLVoucher", g_modName)
+            Throw LANVOVEXError(ex, "GenerateUtilityPLVoucher", g_modName)
         Finally
             ' The inner object is disposed even when the insert throws.
             If objBDT IsNot Nothing Then

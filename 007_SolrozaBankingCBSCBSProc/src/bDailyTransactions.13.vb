@@ -94,7 +94,7 @@ Partial Public Class bDailyTransactions
             End Select
         Catch ex As Exception
             ' Any failure is rethrown with this method name and module name attached.
-            Throw VSTLError(ex, "UpdateChequeDetails", g_modName)
+            Throw LANVOVEXError(ex, "UpdateChequeDetails", g_modName)
         End Try
     End Sub
 
@@ -305,7 +305,7 @@ Partial Public Class bDailyTransactions
             objDraftStock = Nothing : objRemitParam = Nothing : objDrPaid = Nothing : objTrnRemitDetails = Nothing : blnStockAvail = False
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidDraftPayment", g_modName)
+            Throw LANVOVEXError(ex, "IsValidDraftPayment", g_modName)
         End Try
     End Function
 
@@ -376,7 +376,7 @@ Partial Public Class bDailyTransactions
 
             objRemitParam = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidScheduleNumber", g_modName)
+            Throw LANVOVEXError(ex, "IsValidScheduleNumber", g_modName)
         End Try
     End Function
 End Class

@@ -356,9 +356,9 @@ Partial Public Class bDailyTransactions
             ' Reaching here returns the True set at entry.
             Exit Function
         Catch ex As Exception
-            ' Any failure inside, including lookup errors, is rethrown through VSTLError tagged
+            ' Any failure inside, including lookup errors, is rethrown through LANVOVEXError tagged
             ' with this method and module name.
-            Throw VSTLError(ex, "IsValidInstrumentIssue", g_modName)
+            Throw LANVOVEXError(ex, "IsValidInstrumentIssue", g_modName)
         Finally
             ' References are released on every exit path, including the early Return False paths.
             branchData = Nothing
@@ -506,7 +506,7 @@ Partial Public Class bDailyTransactions
                     Result = .InsertUpdateRecord(DataUpdateEnum.UpdateData)
                 End If
 
-                ' The raised error is caught by the Catch below and rethrown through VSTLError.
+                ' The raised error is caught by the Catch below and rethrown through LANVOVEXError.
                 If Result = False Then
                     Err.Raise(-2147221504, GetBusinessMessage(BusinessResource.TransResource, "Trn0216"), GetBusinessMessage(BusinessResource.TransResource, "Trn0217"))
                     Exit Sub
@@ -515,7 +515,7 @@ Partial Public Class bDailyTransactions
 
             Exit Sub
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateIBITDetails", g_modName)
+            Throw LANVOVEXError(ex, "UpdateIBITDetails", g_modName)
         End Try
     End Sub
 

@@ -332,7 +332,7 @@ valid_233:
             End If
 ExitFunction:
         Catch ex As Exception
-            Throw VSTLError(ex, "RejectTrn", g_modName)
+            Throw LANVOVEXError(ex, "RejectTrn", g_modName)
         Finally
             objUser = Nothing
             objPassLevel = Nothing
@@ -364,7 +364,7 @@ ExitFunction:
 10:
             GetCashierTrnDetails = lResult
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCashierTrnDetails", g_modName)
+            Throw LANVOVEXError(ex, "GetCashierTrnDetails", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -385,7 +385,7 @@ ExitFunction:
 10:
             GetClgDetails = lResult
         Catch ex As Exception
-            Throw VSTLError(ex, "GetClgDetails", g_modName)
+            Throw LANVOVEXError(ex, "GetClgDetails", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -406,7 +406,7 @@ ExitFunction:
 10:
             GetGovtDetails = lResult
         Catch ex As Exception
-            Throw VSTLError(ex, "GetGovtDetails", g_modName)
+            Throw LANVOVEXError(ex, "GetGovtDetails", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -427,7 +427,7 @@ ExitFunction:
 10:
             GetUtilityDetails = lResult
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUtilityDetails", g_modName)
+            Throw LANVOVEXError(ex, "GetUtilityDetails", g_modName)
         End Try
     End Function
     Private Function GetThirdPartyProdTrn(Optional ByVal dt As DataTable = Nothing) As Boolean
@@ -443,7 +443,7 @@ ExitFunction:
 10:
             GetThirdPartyProdTrn = lResult
         Catch ex As Exception
-            Throw VSTLError(ex, "GetThirdPartyProdTrn", g_modName)
+            Throw LANVOVEXError(ex, "GetThirdPartyProdTrn", g_modName)
         End Try
     End Function
 
@@ -492,7 +492,7 @@ ExitFunction:
 10:
             GetRemitDetails = lngResult
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRemitDetails", g_modName)
+            Throw LANVOVEXError(ex, "GetRemitDetails", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -525,7 +525,7 @@ ExitFunction:
 10:
             GetIBITDetails = lResult
         Catch ex As Exception
-            Throw VSTLError(ex, "GetIBITDetails", g_modName)
+            Throw LANVOVEXError(ex, "GetIBITDetails", g_modName)
         End Try
     End Function
 

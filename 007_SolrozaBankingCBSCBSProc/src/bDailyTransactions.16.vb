@@ -197,7 +197,7 @@ Partial Public Class bDailyTransactions
 			Return ReturnValue
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "AddNewDeposit", g_modName)
+			Throw LANVOVEXError(ex, "AddNewDeposit", g_modName)
 		End Try
 	End Function
 	
@@ -253,7 +253,7 @@ Partial Public Class bDailyTransactions
 			Return Status
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "Accounts", g_modName)
+			Throw LANVOVEXError(ex, "Accounts", g_modName)
 		End Try
 	End Function
 	Private Function UpdateAccountsInsertMode() As Boolean
@@ -272,7 +272,7 @@ Partial Public Class bDailyTransactions
 			End If
 			Return Status
 		Catch ex As Exception
-			Throw VSTLError(ex, "UpdateAccountsInsertMode", g_modName)
+			Throw LANVOVEXError(ex, "UpdateAccountsInsertMode", g_modName)
 		End Try
 	End Function
 	Private Function UpdateAccountsInsertModeAuthorised() As Boolean
@@ -331,7 +331,7 @@ Partial Public Class bDailyTransactions
 			End With
 			Return Status
 		Catch ex As Exception
-		Throw VSTLError(ex, "UpdateAccountsInsertModeAuthorised", g_modName)
+		Throw LANVOVEXError(ex, "UpdateAccountsInsertModeAuthorised", g_modName)
 		End Try
 	End Function
 	''' <summary>
@@ -369,7 +369,7 @@ Partial Public Class bDailyTransactions
 
 			Return Status
 		Catch ex As Exception
-			Throw VSTLError(ex, "UpdateAccountsInsertModeUnAuthorised", g_modName)
+			Throw LANVOVEXError(ex, "UpdateAccountsInsertModeUnAuthorised", g_modName)
 
 		End Try
 	End Function
@@ -441,7 +441,7 @@ Partial Public Class bDailyTransactions
 			Return Status
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "UpdateAccountsUpdateMode", g_modName)
+			Throw LANVOVEXError(ex, "UpdateAccountsUpdateMode", g_modName)
 		End Try
 	End Function
 	''' <summary>
@@ -461,7 +461,7 @@ Partial Public Class bDailyTransactions
 
 			Return Status
 		Catch ex As Exception
-		Throw VSTLError(ex, "UpdateAccountsUpdateModeDelete", g_modName)
+		Throw LANVOVEXError(ex, "UpdateAccountsUpdateModeDelete", g_modName)
 		Finally
 			objTrans = Nothing
 		End Try
@@ -480,7 +480,7 @@ Partial Public Class bDailyTransactions
 			Return Status
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "UpdateAccountsUpdateModeAutho", g_modName)
+			Throw LANVOVEXError(ex, "UpdateAccountsUpdateModeAutho", g_modName)
 		End Try
 	End Function
 	Private Function UpdateAccountsUpdateModeReject() As Boolean
@@ -517,7 +517,7 @@ Partial Public Class bDailyTransactions
 			Return Status
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "UpdateAccountsUpdateModeReject", g_modName)
+			Throw LANVOVEXError(ex, "UpdateAccountsUpdateModeReject", g_modName)
 		End Try
 	End Function
 
@@ -531,7 +531,7 @@ Partial Public Class bDailyTransactions
 			IsChequeInTransaction = objTrans.IsChequeInTransaction(CLng(AcNo), ChequeNo, mvarAuto, mvarBranchCode)
 			objTrans = Nothing
 		Catch ex As Exception
-			Throw VSTLError(ex, "IsChequeInTransaction", g_modName)
+			Throw LANVOVEXError(ex, "IsChequeInTransaction", g_modName)
 		End Try
 	End Function
 	Public Sub UpdateDebitTransfer(ByRef UpdateMode As DataUpdateEnum)
@@ -560,7 +560,7 @@ Partial Public Class bDailyTransactions
 			End If
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "UpdateDebitTransfer", g_modName)
+			Throw LANVOVEXError(ex, "UpdateDebitTransfer", g_modName)
 		End Try
 	End Sub
 	Public Function GetUnAuthorisedList(ByVal AcNo As Double, _
@@ -573,7 +573,7 @@ Partial Public Class bDailyTransactions
 			GetUnAuthorisedList = objTrans.GetUnAuthorisedList(CLng(AcNo), balEnq, pBranchCode)
 			objTrans = Nothing
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetUnAuthorisedList", g_modName)
+			Throw LANVOVEXError(ex, "GetUnAuthorisedList", g_modName)
 		End Try
 	End Function
 	''' <summary>
@@ -618,7 +618,7 @@ Partial Public Class bDailyTransactions
 			End With
 	ExitFunction:
 		Catch ex As Exception
-			Throw VSTLError(ex, "DepositPayment", g_modName)
+			Throw LANVOVEXError(ex, "DepositPayment", g_modName)
 		End Try
 	End Function
 	

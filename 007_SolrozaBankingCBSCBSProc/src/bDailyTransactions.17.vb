@@ -94,7 +94,7 @@ Partial Public Class bDailyTransactions
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByTokenId", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordByTokenId", g_modName)
         Finally
             myDailyTransactions = Nothing
             dt1 = Nothing
@@ -115,7 +115,7 @@ Partial Public Class bDailyTransactions
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "SaveDepositDetailsBeforeUpdation", g_modName)
+            Throw LANVOVEXError(ex, "SaveDepositDetailsBeforeUpdation", g_modName)
         End Try
     End Function
 
@@ -126,7 +126,7 @@ Partial Public Class bDailyTransactions
         Dim myrow As DataRow
         Dim dOpnBalance As Decimal
         Dim bnNature As Byte
-        ' This runs outside the Try, so a failure here is not wrapped by VSTLError.
+        ' This runs outside the Try, so a failure here is not wrapped by LANVOVEXError.
         bnNature = GetBankNature()
         Try
             myDailyTransactions = New dDailytransactions
@@ -240,7 +240,7 @@ Partial Public Class bDailyTransactions
                 Return dt
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForPartyStatement", g_modName)
+            Throw LANVOVEXError(ex, "GetListForPartyStatement", g_modName)
         Finally
             myDailyTransactions = Nothing
             dt = Nothing
@@ -258,7 +258,7 @@ Partial Public Class bDailyTransactions
             WorkingSummary = myDailyTransactions.WorkingSummary(iBranchCode, UserWise, workingDate, fromDate, toDate, groupNm, subGroupNm)
             myDailyTransactions = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "WorkingSummary", g_modName)
+            Throw LANVOVEXError(ex, "WorkingSummary", g_modName)
         End Try
 
     End Function
@@ -271,7 +271,7 @@ Partial Public Class bDailyTransactions
             PassingSummaryNet = myDailyTransactions.PassingSummaryNet(iBranchCode, UserWise)
             myDailyTransactions = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "PassingSummaryNet", g_modName)
+            Throw LANVOVEXError(ex, "PassingSummaryNet", g_modName)
         End Try
 
     End Function
@@ -283,7 +283,7 @@ Partial Public Class bDailyTransactions
             myDailyTransactions = New dDailytransactions
             Return myDailyTransactions.PassingSummary(iBranchCode, iUserID)
         Catch ex As Exception
-            Throw VSTLError(ex, "PassingSummary", g_modName)
+            Throw LANVOVEXError(ex, "PassingSummary", g_modName)
         End Try
 
     End Function
@@ -388,7 +388,7 @@ Partial Public Class bDailyTransactions
             TrnDate = System.DBNull.Value
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidForMultipleWithDr", g_modName)
+            Throw LANVOVEXError(ex, "IsValidForMultipleWithDr", g_modName)
         End Try
     End Function
 
@@ -474,7 +474,7 @@ Partial Public Class bDailyTransactions
             MyMultipleCashWithDr = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateMultipleCashWithDrawal", g_modName)
+            Throw LANVOVEXError(ex, "UpdateMultipleCashWithDrawal", g_modName)
         End Try
 
 GoExit:
@@ -511,7 +511,7 @@ GoExit:
             End If
             myToken = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidTokenForTrn", g_modName)
+            Throw LANVOVEXError(ex, "IsValidTokenForTrn", g_modName)
         End Try
     End Function
 End Class

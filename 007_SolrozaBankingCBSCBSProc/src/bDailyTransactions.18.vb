@@ -60,7 +60,7 @@ Partial Public Class bDailyTransactions
 
             GetMultipleDrRecordsByTokenID = True
         Catch ex As Exception
-            Throw VSTLError(ex, ProcName, g_modName)
+            Throw LANVOVEXError(ex, ProcName, g_modName)
         End Try
     End Function
 
@@ -129,7 +129,7 @@ Partial Public Class bDailyTransactions
 
             IsValidToken_MultipleDr = True
         Catch ex As Exception
-            Throw VSTLError(ex, ProcName, g_modName)
+            Throw LANVOVEXError(ex, ProcName, g_modName)
         End Try
     End Function
 
@@ -158,7 +158,7 @@ Partial Public Class bDailyTransactions
 
             Return Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, ProcName, g_modName)
+            Throw LANVOVEXError(ex, ProcName, g_modName)
         End Try
     End Function
 
@@ -171,7 +171,7 @@ Partial Public Class bDailyTransactions
 
             Return MyDailyData.GetListForMultipleDepTakenFromCashier(iBranchId, vTrnDate, lngCashierAuto, TrnAuthoStat)
         Catch ex As Exception
-            Throw VSTLError(ex, ProcName, g_modName)
+            Throw LANVOVEXError(ex, ProcName, g_modName)
         End Try
     End Function
 
@@ -330,7 +330,7 @@ Partial Public Class bDailyTransactions
             RaiseEvent NotifyEventMsg(strEventMsg)
 
         Catch ex As Exception
-            Throw VSTLError(ex, ProcName, g_modName)
+            Throw LANVOVEXError(ex, ProcName, g_modName)
         Finally
             objMstRem = Nothing
             objChrgClc = Nothing
@@ -366,7 +366,7 @@ Partial Public Class bDailyTransactions
             ValueDate = System.DBNull.Value
             Return Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, ProcName, g_modName)
+            Throw LANVOVEXError(ex, ProcName, g_modName)
         End Try
     End Function
 
@@ -378,7 +378,7 @@ Partial Public Class bDailyTransactions
             objToken = New bTokenMaster
             ReleaseToken = objToken.ReleaseToken(iBranchId, sTokenId)
         Catch ex As Exception
-            Throw VSTLError(ex, ProcName, g_modName)
+            Throw LANVOVEXError(ex, ProcName, g_modName)
         End Try
     End Function
 
@@ -406,7 +406,7 @@ Partial Public Class bDailyTransactions
 
             objBranch = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, ProcName, g_modName)
+            Throw LANVOVEXError(ex, ProcName, g_modName)
         End Try
 
         Return bResult

@@ -146,7 +146,7 @@ Partial Public Class bDailyTransactions
             GetUnTalliedTransferBatchLst = dtTrfLst
         Catch ex As Exception
             ' Every failure is rethrown wrapped with the method and module name.
-            Throw VSTLError(ex, "GetUnTalliedTransferBatchLst", g_modName)
+            Throw LANVOVEXError(ex, "GetUnTalliedTransferBatchLst", g_modName)
         End Try
     End Function
 #End Region
@@ -164,7 +164,7 @@ Partial Public Class bDailyTransactions
             cDailyTran = New CBSData.dDailytransactions
             GetAutoNoListByScrollID = cDailyTran.GetAutoNoListByScrollID(vTrnDate, lgBranchId, lgScrollId, tAuthoStat, False)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAutoNoListByScrollID", g_modName)
+            Throw LANVOVEXError(ex, "GetAutoNoListByScrollID", g_modName)
         End Try
     End Function
 
@@ -201,7 +201,7 @@ Partial Public Class bDailyTransactions
             Next
             GetTransListByTransferScrollID = dtAuto
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTransListByTransferScrollID", g_modName)
+            Throw LANVOVEXError(ex, "GetTransListByTransferScrollID", g_modName)
         End Try
     End Function
 #End Region
@@ -295,7 +295,7 @@ Partial Public Class bDailyTransactions
                 GetTrnLstForTransferByScroll = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTrnLstForTransferByScroll", g_modName)
+            Throw LANVOVEXError(ex, "GetTrnLstForTransferByScroll", g_modName)
         End Try
     End Function
 
@@ -319,7 +319,7 @@ Partial Public Class bDailyTransactions
             End If
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidDebitMaxSlipAmount", g_modName)
+            Throw LANVOVEXError(ex, "IsValidDebitMaxSlipAmount", g_modName)
         Finally
             cBranch = Nothing
         End Try

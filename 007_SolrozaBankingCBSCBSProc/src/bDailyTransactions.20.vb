@@ -2079,7 +2079,7 @@ Exit_Sub:
         Catch exp As Exception
             ' Every failure is rethrown wrapped with this method's name. Entries already inserted
             ' are not undone here.
-            Throw VSTLError(exp, "SaveDepositTransaction", g_modName)
+            Throw LANVOVEXError(exp, "SaveDepositTransaction", g_modName)
 
         End Try
     End Function

@@ -41,7 +41,7 @@ Partial Public Class bDailyTransactions
             ''Disconnect the DataEnvironment
             objCommand = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckDDPaidInAuthorisedLst", g_modName)
+            Throw LANVOVEXError(ex, "CheckDDPaidInAuthorisedLst", g_modName)
         End Try
 
     End Function
@@ -81,7 +81,7 @@ Partial Public Class bDailyTransactions
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidHOPayment", g_modName)
+            Throw LANVOVEXError(ex, "IsValidHOPayment", g_modName)
         End Try
 
     End Function
@@ -94,7 +94,7 @@ Partial Public Class bDailyTransactions
 
             MarkDDPaid = True
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidHOPayment", g_modName)
+            Throw LANVOVEXError(ex, "IsValidHOPayment", g_modName)
         End Try
     End Function
     Public Function UpdateUnTallyTransferBatchByOprOrNode(ByVal lgBranchId As Integer,
@@ -115,7 +115,7 @@ Partial Public Class bDailyTransactions
             Return UpdateUnTallyTransferBatchByOprOrNode
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateUnTallyTransferBatchByOprOrNode", g_modName)
+            Throw LANVOVEXError(ex, "UpdateUnTallyTransferBatchByOprOrNode", g_modName)
         Finally
             objTransactions = Nothing
         End Try
@@ -129,7 +129,7 @@ Partial Public Class bDailyTransactions
             IsTokenInTrn = objTransactions.IsTokenInTrn(mvarTokenID, mvarBranchCode)
             objTransactions = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "IsTokenInTrn", g_modName)
+            Throw LANVOVEXError(ex, "IsTokenInTrn", g_modName)
         End Try
     End Function
     Public Function PassTransferBatch(ByVal OptionForAutho As TransactionPassRejectEnum,
@@ -198,7 +198,7 @@ Partial Public Class bDailyTransactions
                 PassTransferBatch = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "PassTransferBatch", g_modName)
+            Throw LANVOVEXError(ex, "PassTransferBatch", g_modName)
         End Try
     End Function
     Public Function GetListForDenominationEntry(ByVal lgBranchId As Integer, Optional ByRef pCurrencyCode As String = "",
@@ -218,7 +218,7 @@ Partial Public Class bDailyTransactions
             GetListForDenominationEntry = objTrn.GetListForDenominationEntry(lgBranchId, curr, pAutoNo, blnUnAutho, intOpr)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForDenominationEntry", g_modName)
+            Throw LANVOVEXError(ex, "GetListForDenominationEntry", g_modName)
         Finally
             ''Disconnect the DataEnvironment
             objTrn = Nothing
@@ -260,7 +260,7 @@ Partial Public Class bDailyTransactions
             objTrans = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateDailyTransaction", g_modName)
+            Throw LANVOVEXError(ex, "UpdateDailyTransaction", g_modName)
         End Try
     End Function
 
@@ -290,7 +290,7 @@ Partial Public Class bDailyTransactions
 
             objBr = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "IsRemitBrExists", g_modName)
+            Throw LANVOVEXError(ex, "IsRemitBrExists", g_modName)
         End Try
     End Function
 

@@ -292,7 +292,7 @@ Partial Public Class bDailyTransactions
             Return True
         Catch ex As Exception
             ' Errors are rethrown wrapped with the procedure and module names.
-            Throw VSTLError(ex, Procname, g_modName)
+            Throw LANVOVEXError(ex, Procname, g_modName)
         Finally
             lARecs = Nothing
             lBills = Nothing
@@ -346,7 +346,7 @@ Partial Public Class bDailyTransactions
             End If
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, Procname, g_modName)
+            Throw LANVOVEXError(ex, Procname, g_modName)
         End Try
     End Function
 
@@ -383,7 +383,7 @@ Partial Public Class bDailyTransactions
 
             lPatRec = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, Procname, g_modName)
+            Throw LANVOVEXError(ex, Procname, g_modName)
         End Try
     End Sub
 
@@ -413,7 +413,7 @@ Partial Public Class bDailyTransactions
 
             lPatRec = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, Procname, g_modName)
+            Throw LANVOVEXError(ex, Procname, g_modName)
         End Try
     End Sub
 
@@ -440,7 +440,7 @@ Partial Public Class bDailyTransactions
             End If
             lUser = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, Procname, g_modName)
+            Throw LANVOVEXError(ex, Procname, g_modName)
         End Try
     End Sub
 
@@ -454,7 +454,7 @@ Partial Public Class bDailyTransactions
             GetTotalDDIssueOrPaymentAmt = lParaObjects.GetTotalDDIssueOrPaymentAmt(pDDIssuePayTp, lgBranchId)
             lParaObjects = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, Procname, g_modName)
+            Throw LANVOVEXError(ex, Procname, g_modName)
         End Try
     End Function
     Public Function IsValidAutho1_2() As Boolean
@@ -502,7 +502,7 @@ Partial Public Class bDailyTransactions
 
             lUser = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, Procname, g_modName)
+            Throw LANVOVEXError(ex, Procname, g_modName)
         End Try
     End Function
 End Class

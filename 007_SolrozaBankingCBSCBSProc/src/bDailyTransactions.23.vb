@@ -78,7 +78,7 @@ Partial Public Class bDailyTransactions
             mvarTransactionCode = 0
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InitTrn", g_modName)
+            Throw LANVOVEXError(ex, "InitTrn", g_modName)
         End Try
     End Sub
 
@@ -93,7 +93,7 @@ Partial Public Class bDailyTransactions
             rsMain = objDailyTrn.GetRecord(0, FetchWorkingDate(9999), 1, strQuery)
             InsertRecordFromDaily = True
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertRecordFromDaily", g_modName)
+            Throw LANVOVEXError(ex, "InsertRecordFromDaily", g_modName)
         End Try
     End Function
 
@@ -106,7 +106,7 @@ Partial Public Class bDailyTransactions
             objDailyTrn = New dDailytransactions
             vWorkingDate = FetchWorkingDate()
             ' CDate throws if the working date cannot be converted, and the error is rethrown
-            ' through VSTLError.
+            ' through LANVOVEXError.
             If objDailyTrn.Transfer2MonthlyTable(CDate(vWorkingDate)) = True Then
                 Transfer2MonthlyTable = True
             Else
@@ -114,7 +114,7 @@ Partial Public Class bDailyTransactions
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Transfer2MonthlyTable", g_modName)
+            Throw LANVOVEXError(ex, "Transfer2MonthlyTable", g_modName)
         End Try
     End Function
 #End Region
@@ -177,7 +177,7 @@ Partial Public Class bDailyTransactions
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidLocker", g_modName)
+            Throw LANVOVEXError(ex, "IsValidLocker", g_modName)
         Finally
             objLocker = Nothing
         End Try
@@ -202,7 +202,7 @@ Partial Public Class bDailyTransactions
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLockerTrnDetails", g_modName)
+            Throw LANVOVEXError(ex, "GetLockerTrnDetails", g_modName)
         End Try
 
     End Function
@@ -262,7 +262,7 @@ Partial Public Class bDailyTransactions
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidPensionPayment", g_modName)
+            Throw LANVOVEXError(ex, "IsValidPensionPayment", g_modName)
         Finally
             objPension = Nothing
         End Try
@@ -331,7 +331,7 @@ Partial Public Class bDailyTransactions
 
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateLockerDetails", g_modName)
+            Throw LANVOVEXError(ex, "UpdateLockerDetails", g_modName)
         End Try
     End Function
 
@@ -419,7 +419,7 @@ Partial Public Class bDailyTransactions
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "SpliEntry", g_modName)
+            Throw LANVOVEXError(ex, "SpliEntry", g_modName)
         End Try
     End Function
 
@@ -442,7 +442,7 @@ Partial Public Class bDailyTransactions
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "MakeEntryInTrnPassBook", g_modName)
+            Throw LANVOVEXError(ex, "MakeEntryInTrnPassBook", g_modName)
         End Try
 
     End Function
@@ -468,7 +468,7 @@ Partial Public Class bDailyTransactions
             Return dailyAccount.IsFirstTrnEntryofTheAc(dblAcNo)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsFirstTrnEntryofTheAc", g_modName)
+            Throw LANVOVEXError(ex, "IsFirstTrnEntryofTheAc", g_modName)
         End Try
     End Function
 
@@ -528,7 +528,7 @@ Partial Public Class bDailyTransactions
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "isTrnValidForFirstEntry", g_modName)
+            Throw LANVOVEXError(ex, "isTrnValidForFirstEntry", g_modName)
         Finally
             objType = Nothing
         End Try
@@ -573,7 +573,7 @@ Partial Public Class bDailyTransactions
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "isTrnValidDuringNewAcPeriod", g_modName)
+            Throw LANVOVEXError(ex, "isTrnValidDuringNewAcPeriod", g_modName)
         Finally
             objType = Nothing
         End Try
@@ -605,7 +605,7 @@ Partial Public Class bDailyTransactions
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "isInsuranceExpired", g_modName)
+            Throw LANVOVEXError(ex, "isInsuranceExpired", g_modName)
         Finally
             limitAccount = Nothing
         End Try
@@ -628,7 +628,7 @@ Partial Public Class bDailyTransactions
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "isDrTrnAllowedAfterInsExp", g_modName)
+            Throw LANVOVEXError(ex, "isDrTrnAllowedAfterInsExp", g_modName)
         Finally
             objType = Nothing
         End Try
@@ -652,7 +652,7 @@ Partial Public Class bDailyTransactions
                 Return Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForBackDatedTrn", g_modName)
+            Throw LANVOVEXError(ex, "GetListForBackDatedTrn", g_modName)
         End Try
     End Function
 

@@ -135,7 +135,7 @@ Cleanup:
             objDT = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "MakeBackDatedCorrectionEntries", g_modName)
+            Throw LANVOVEXError(ex, "MakeBackDatedCorrectionEntries", g_modName)
         End Try
     End Function
 
@@ -172,7 +172,7 @@ Cleanup:
                 ' cheque number in 30-36 and particulars in 37-66. For example, "0000000012345"
                 ' followed by "01" gives account 12345 with CrDr 1. An empty record, such as one
                 ' after a trailing "|", makes CDbl throw, and the error is rethrown through
-                ' VSTLError.
+                ' LANVOVEXError.
                 Me.AcNo = CDbl(Mid(vRowData(intRecCount), 1, 13))
                 Me.BranchCode = lgBranchId
                 Me.TrnDate = vDate
@@ -227,7 +227,7 @@ Cleanup:
             bRtn = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ProcessingDDBCAsciiFileData", g_modName)
+            Throw LANVOVEXError(ex, "ProcessingDDBCAsciiFileData", g_modName)
         End Try
         Return bRtn
     End Function
@@ -302,7 +302,7 @@ Cleanup:
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "MakeEntryOFNormalAsciiData", g_modName)
+            Throw LANVOVEXError(ex, "MakeEntryOFNormalAsciiData", g_modName)
         End Try
     End Function
 
@@ -314,7 +314,7 @@ Cleanup:
         Try
             getCalChargesAmount = GetChargesAmount(iChgType, iPatternNo, crAmount)
         Catch ex As Exception
-            Throw VSTLError(ex, "getCalChargesAmount", g_modName)
+            Throw LANVOVEXError(ex, "getCalChargesAmount", g_modName)
         End Try
     End Function
 
@@ -336,7 +336,7 @@ Cleanup:
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "getWaivedCharges", g_modName)
+            Throw LANVOVEXError(ex, "getWaivedCharges", g_modName)
         Finally
             objChgWv = Nothing
         End Try
@@ -396,7 +396,7 @@ Cleanup:
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateIRChargesVouchers", g_modName)
+            Throw LANVOVEXError(ex, "GenerateIRChargesVouchers", g_modName)
         End Try
     End Function
 
@@ -444,7 +444,7 @@ Cleanup:
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForSpecifiedCriterias", g_modName)
+            Throw LANVOVEXError(ex, "GetListForSpecifiedCriterias", g_modName)
         End Try
     End Function
 
@@ -457,7 +457,7 @@ Cleanup:
             ' Returns whatever the data layer reports; the earlier True is always overwritten.
             UpdateImmediatePrintFlag = dlDailyTrn.UpdateImmediatePrintFlag(lgBranchId, lgAuto)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateImmediatePrintFlag", g_modName)
+            Throw LANVOVEXError(ex, "UpdateImmediatePrintFlag", g_modName)
         End Try
 
     End Function
@@ -469,7 +469,7 @@ Cleanup:
             obj = New bInwardReturn
             getHowManyTimesChequeReturn = obj.NoofTimesChequeReturned(lgChqNo, dblAcNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "getHowManyTimesChequeReturn", g_modName)
+            Throw LANVOVEXError(ex, "getHowManyTimesChequeReturn", g_modName)
         End Try
     End Function
 
@@ -482,7 +482,7 @@ Cleanup:
             dlDailyTrn = New dDailytransactions
             UpdateDataNotFoundPrint = dlDailyTrn.UpdateDataNotFoundPrint(lgBranchId, lgAuto)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateImmediatePrintFlag", g_modName)
+            Throw LANVOVEXError(ex, "UpdateImmediatePrintFlag", g_modName)
         End Try
     End Function
 

@@ -98,7 +98,7 @@ Partial Public Class bDailyTransactions
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "getFundsForVchPassing", g_modName)
+            Throw LANVOVEXError(ex, "getFundsForVchPassing", g_modName)
         End Try
 
     End Function
@@ -233,7 +233,7 @@ Partial Public Class bDailyTransactions
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateFundsSweepingVouchers", g_modName)
+            Throw LANVOVEXError(ex, "GenerateFundsSweepingVouchers", g_modName)
         End Try
 
     End Function

@@ -189,7 +189,7 @@ Partial Public Class bDailyTransactions : Inherits BusinessCommon : Implements I
                 End If
             End If
         Catch exp As Exception
-            Throw (VSTLError(exp, "UpdateLoanReversalTransactions", g_modName))
+            Throw (LANVOVEXError(exp, "UpdateLoanReversalTransactions", g_modName))
         End Try
     End Function
 

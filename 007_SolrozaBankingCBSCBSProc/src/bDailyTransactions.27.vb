@@ -182,7 +182,7 @@ Partial Public Class bDailyTransactions
         Catch e As Exception
             ' The error is rethrown wrapped with the method and module name; no partial result is
             ' returned.
-            Throw VSTLError(e, "UpdateLoanTranasaction", g_modName)
+            Throw LANVOVEXError(e, "UpdateLoanTranasaction", g_modName)
         End Try
     End Function
 
@@ -249,7 +249,7 @@ Partial Public Class bDailyTransactions
 			End If
 			Return bRetVal
 		Catch e As Exception
-			Throw VSTLError(e, "isValidLoanDisbAmount", g_modName)
+			Throw LANVOVEXError(e, "isValidLoanDisbAmount", g_modName)
 		End Try
 	End Function
 
@@ -281,7 +281,7 @@ Partial Public Class bDailyTransactions
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLoanDisbursementListForReversal", g_modName)
+            Throw LANVOVEXError(ex, "GetLoanDisbursementListForReversal", g_modName)
         End Try
     End Function
 
@@ -312,7 +312,7 @@ Partial Public Class bDailyTransactions
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLoanInstallmentReversalList", g_modName)
+            Throw LANVOVEXError(ex, "GetLoanInstallmentReversalList", g_modName)
         End Try
     End Function
 

@@ -180,10 +180,10 @@ Partial Public Class bDailyTransactions
 
             End If
         Catch ex As Exception
-            ' Errors are rethrown wrapped by VSTLError, so callers see an exception rather than a
+            ' Errors are rethrown wrapped by LANVOVEXError, so callers see an exception rather than a
             ' False return.
             blnReturn = False
-            Throw VSTLError(ex, "MarkLoanInstallmentReversal", g_modName)
+            Throw LANVOVEXError(ex, "MarkLoanInstallmentReversal", g_modName)
         Finally
 
         End Try
@@ -212,7 +212,7 @@ Partial Public Class bDailyTransactions
                 Call FillLoanInfo(pobjAccounts, pAmount)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "FillLoanInfoCommon", g_modName)
+            Throw LANVOVEXError(ex, "FillLoanInfoCommon", g_modName)
         End Try
     End Sub
 
@@ -305,7 +305,7 @@ Partial Public Class bDailyTransactions
             vsPrincipal3 = decPrincipal3
             objCBSInst = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "FillLoanInfo", g_modName)
+            Throw LANVOVEXError(ex, "FillLoanInfo", g_modName)
         End Try
     End Sub
 
@@ -341,7 +341,7 @@ Partial Public Class bDailyTransactions
             Me.decRecPrincipal = decRecPrincipal
             Exit Sub
         Catch ex As Exception
-            Throw VSTLError(ex, "ShowExtraLoanDtl", g_modName)
+            Throw LANVOVEXError(ex, "ShowExtraLoanDtl", g_modName)
         End Try
     End Sub
 
@@ -475,7 +475,7 @@ Partial Public Class bDailyTransactions
             decRecPrincipal = decVouAmt
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillLoanRepaymentForBRISAREL", g_modName)
+            Throw LANVOVEXError(ex, "FillLoanRepaymentForBRISAREL", g_modName)
         Finally
 
         End Try

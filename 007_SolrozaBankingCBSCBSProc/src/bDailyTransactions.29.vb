@@ -189,7 +189,7 @@ Partial Public Class bDailyTransactions
         Catch ex As Exception
             ' Every exception is rethrown wrapped with this method's name, so callers never
             ' receive a raw exception from here.
-            Throw VSTLError(ex, "MarkLoanInt_Pen_ChgReversal", g_modName)
+            Throw LANVOVEXError(ex, "MarkLoanInt_Pen_ChgReversal", g_modName)
         End Try
     End Function
 
@@ -387,7 +387,7 @@ Partial Public Class bDailyTransactions
 
         Catch ex As Exception
             ' Exceptions are wrapped with this method's name and rethrown.
-            Throw VSTLError(ex, "MarkLoanIntReversal_forRecvPay", g_modName)
+            Throw LANVOVEXError(ex, "MarkLoanIntReversal_forRecvPay", g_modName)
         End Try
     End Function
 
@@ -528,7 +528,7 @@ Partial Public Class bDailyTransactions
 
         Catch ex As Exception
             ' Exceptions are wrapped with this method's name and rethrown.
-            Throw VSTLError(ex, "MarkLoanPrincipleReversal", g_modName)
+            Throw LANVOVEXError(ex, "MarkLoanPrincipleReversal", g_modName)
         End Try
     End Function
 #End Region

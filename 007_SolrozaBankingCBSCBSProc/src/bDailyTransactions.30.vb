@@ -65,7 +65,7 @@ Partial Public Class bDailyTransactions
             myCustObj = Nothing
             Return bFound
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidNewLoanReversalAc", g_modName)
+            Throw LANVOVEXError(ex, "IsValidNewLoanReversalAc", g_modName)
         End Try
     End Function
 
@@ -85,7 +85,7 @@ Partial Public Class bDailyTransactions
                 .InsertUpdateRecord(UpdateMode)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateSpecialTransaction", g_modName)
+            Throw LANVOVEXError(ex, "UpdateSpecialTransaction", g_modName)
         End Try
     End Function
 
@@ -99,7 +99,7 @@ Partial Public Class bDailyTransactions
             ' Results come back only through the ByRef totals; the return value is always Nothing.
             Return Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToMarkInwardClgOver", g_modName)
+            Throw LANVOVEXError(ex, "GetListToMarkInwardClgOver", g_modName)
         End Try
     End Function
 
@@ -141,7 +141,7 @@ Partial Public Class bDailyTransactions
                 ErrorStr = GetBusinessMessage(BusinessResource.TransResource, "Trn0403") & "|"
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateInwardClgOverDiffEntry", g_modName)
+            Throw LANVOVEXError(ex, "GenerateInwardClgOverDiffEntry", g_modName)
         End Try
     End Function
 
@@ -163,7 +163,7 @@ Partial Public Class bDailyTransactions
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLoanInt_Pen_ChgListForReversal", g_modName)
+            Throw LANVOVEXError(ex, "GetLoanInt_Pen_ChgListForReversal", g_modName)
         End Try
     End Function
 
@@ -173,7 +173,7 @@ Partial Public Class bDailyTransactions
             myData = New dDailytransactions
             GetMaxLoanDisbAmtForAllotment = myData.GetMaxLoanDisbAmtForAllotment(dblAcNo, vrTrnDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMaxLoanDisbAmtForAllotment", g_modName)
+            Throw LANVOVEXError(ex, "GetMaxLoanDisbAmtForAllotment", g_modName)
         End Try
     End Function
 
@@ -219,7 +219,7 @@ Partial Public Class bDailyTransactions
                 myDataTb = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateDisbursementSchedule", g_modName)
+            Throw LANVOVEXError(ex, "UpdateDisbursementSchedule", g_modName)
         End Try
     End Function
 
@@ -228,7 +228,7 @@ Partial Public Class bDailyTransactions
             ' Every account is accepted; the result is always True.
             IsValidForLoanDrChargesMain = True
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidForLoanDrChargesMain", g_modName)
+            Throw LANVOVEXError(ex, "IsValidForLoanDrChargesMain", g_modName)
         End Try
     End Function
 
@@ -317,7 +317,7 @@ Partial Public Class bDailyTransactions
             End If
             MyDrChgObj = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkLoanCharges", g_modName)
+            Throw LANVOVEXError(ex, "MarkLoanCharges", g_modName)
         End Try
     End Function
 
@@ -354,7 +354,7 @@ Partial Public Class bDailyTransactions
             MyChgCalc = Nothing
             Return crRtnCharges
         Catch ex As Exception
-            Throw VSTLError(ex, "getFundsSweepChgs", g_modName)
+            Throw LANVOVEXError(ex, "getFundsSweepChgs", g_modName)
         End Try
     End Function
 
@@ -394,7 +394,7 @@ Partial Public Class bDailyTransactions
             End If
             MySplTrnObj.InsertUpdateRecord(DataUpdateEnum.Insert)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateTrnSplForConstBankDDChq", g_modName)
+            Throw LANVOVEXError(ex, "UpdateTrnSplForConstBankDDChq", g_modName)
         End Try
     End Function
     Private Function PostOthPayTDSVoucher(ByVal pAcno As Double, ByVal pTDSAmount As Decimal, Optional ByRef IsUpdateForCorrection As Boolean = False, Optional ByRef pTaxVchAuto As Integer = 0) As Boolean
@@ -466,7 +466,7 @@ Partial Public Class bDailyTransactions
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PostOthPayTDSVoucher", g_modName)
+            Throw LANVOVEXError(ex, "PostOthPayTDSVoucher", g_modName)
         Finally
             objOtherPayVch = Nothing
         End Try
@@ -543,7 +543,7 @@ Partial Public Class bDailyTransactions
             End If
             PostOffLine = False
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateOffLineTransaction", g_modName)
+            Throw LANVOVEXError(ex, "UpdateOffLineTransaction", g_modName)
         End Try
     End Function
 
@@ -563,7 +563,7 @@ Partial Public Class bDailyTransactions
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsTrnOfOtherCity", g_modName)
+            Throw LANVOVEXError(ex, "IsTrnOfOtherCity", g_modName)
         End Try
     End Function
 

@@ -33,7 +33,7 @@ Partial Public Class bDailyTransactions
             objPassInd = Nothing
          End If
       Catch ex As Exception
-         Throw basGen.VSTLError(ex, "UpdatePassingTrnIndicators", g_modName)
+         Throw basGen.LANVOVEXError(ex, "UpdatePassingTrnIndicators", g_modName)
       End Try
    End Sub
 
@@ -48,7 +48,7 @@ Partial Public Class bDailyTransactions
          GetInwdRetChg = objChgCalc.GetRunTimeChgForPatternSubPattern(pAcno, 10, pPattern, pSubPattern, poutPLAcno, pTrnAmt, pTrnAmt, 0, False, False, 0, 0, "", "", 0, False, 0, 0)
          objChgCalc = Nothing
       Catch ex As Exception
-         Throw basGen.VSTLError(ex, "GetInwdRetChg", g_modName)
+         Throw basGen.LANVOVEXError(ex, "GetInwdRetChg", g_modName)
       End Try
    End Function
 
@@ -74,7 +74,7 @@ Partial Public Class bDailyTransactions
          objDisbSchd = Nothing
          dtDisb = Nothing
       Catch ex As Exception
-         Throw basGen.VSTLError(ex, "IsDisbAmountAvail", g_modName)
+         Throw basGen.LANVOVEXError(ex, "IsDisbAmountAvail", g_modName)
       End Try
    End Function
 
@@ -110,7 +110,7 @@ Partial Public Class bDailyTransactions
          End If
          objChgCalc = Nothing
       Catch ex As Exception
-         Throw basGen.VSTLError(ex, "CalculateCommission_Exchange", g_modName)
+         Throw basGen.LANVOVEXError(ex, "CalculateCommission_Exchange", g_modName)
       End Try
    End Function
 
@@ -125,7 +125,7 @@ Partial Public Class bDailyTransactions
          GetInwdRetChg = objChgCalc.GetRunTimeChgForPatternSubPattern(pAcno, 10, pPattern, pSubPattern, poutPLAcno, pTrnAmt, pTrnAmt, 0, False, False, 0, 0, "", "", 0, False, 0, 0)
          objChgCalc = Nothing
       Catch ex As Exception
-         Throw basGen.VSTLError(ex, "GetInwdRetChg", g_modName)
+         Throw basGen.LANVOVEXError(ex, "GetInwdRetChg", g_modName)
       End Try
    End Function
 
@@ -138,7 +138,7 @@ Partial Public Class bDailyTransactions
          MarkUsedAmountInDisbSchd = objDisbSchd.UpdateUsedAmountInSchd(CLng(AcNo), CDate(TrnDate), Amount)
          objDisbSchd = Nothing
       Catch ex As Exception
-         Throw basGen.VSTLError(ex, "MarkUsedAmountInDisbSchd", g_modName)
+         Throw basGen.LANVOVEXError(ex, "MarkUsedAmountInDisbSchd", g_modName)
       End Try
    End Function
 
@@ -149,7 +149,7 @@ Partial Public Class bDailyTransactions
          objDisbSchd.ReverseDisbAmountInSchd(dblAcNo, crRevAmt)
          objDisbSchd = Nothing
       Catch ex As Exception
-         Throw basGen.VSTLError(ex, "ReverseDisbEffectsInSchd", g_modName)
+         Throw basGen.LANVOVEXError(ex, "ReverseDisbEffectsInSchd", g_modName)
       End Try
       Return Nothing
    End Function
@@ -167,7 +167,7 @@ Partial Public Class bDailyTransactions
          End If
          Return Nothing
       Catch ex As Exception
-         Throw basGen.VSTLError(ex, "GetListForTrnCorrection_Deletion", g_modName)
+         Throw basGen.LANVOVEXError(ex, "GetListForTrnCorrection_Deletion", g_modName)
       End Try
    End Function
 
@@ -232,7 +232,7 @@ CleanUp:
          objTrnLoan = Nothing
          objDisbSchd = Nothing
       Catch ex As Exception
-         Throw basGen.VSTLError(ex, "DeleteLoanTransaction", g_modName)
+         Throw basGen.LANVOVEXError(ex, "DeleteLoanTransaction", g_modName)
       End Try
    End Function
 
@@ -287,7 +287,7 @@ CleanUp:
          End If
          objDaily = Nothing
       Catch ex As Exception
-         Throw basGen.VSTLError(ex, "DeleteRDTransactions", g_modName)
+         Throw basGen.LANVOVEXError(ex, "DeleteRDTransactions", g_modName)
       End Try
    End Function
 
@@ -352,7 +352,7 @@ CleanUp:
             End If
          End If
       Catch ex As Exception
-         Throw basGen.VSTLError(ex, "MarkForDeletion", g_modName)
+         Throw basGen.LANVOVEXError(ex, "MarkForDeletion", g_modName)
       End Try
    End Function
 
@@ -388,7 +388,7 @@ CleanUp:
          End If
          objUser = Nothing
       Catch ex As Exception
-         Throw basGen.VSTLError(ex, "isValidForDeleteMarking", g_modName)
+         Throw basGen.LANVOVEXError(ex, "isValidForDeleteMarking", g_modName)
       End Try
    End Function
 
@@ -399,7 +399,7 @@ CleanUp:
             End If
          End With
       Catch ex As Exception
-         Throw basGen.VSTLError(ex, "UpateTrnSplForOtherPay", g_modName)
+         Throw basGen.LANVOVEXError(ex, "UpateTrnSplForOtherPay", g_modName)
       End Try
    End Function
 
@@ -458,7 +458,7 @@ CleanUp:
             End If
          End If
       Catch ex As Exception
-         Throw basGen.VSTLError(ex, "GetTaxVchNoAgainstOthPay", g_modName)
+         Throw basGen.LANVOVEXError(ex, "GetTaxVchNoAgainstOthPay", g_modName)
       Finally
          objDaily = Nothing
          dtTrn = Nothing

@@ -78,7 +78,7 @@ Partial Public Class bDailyTransactions
         Catch ex As Exception
             ' Exceptions are rethrown wrapped with the method and module names; callers never see
             ' the False path for them.
-            Throw VSTLError(ex, "DelTaxVchNoAgainstOthPay", g_modName)
+            Throw LANVOVEXError(ex, "DelTaxVchNoAgainstOthPay", g_modName)
         Finally
             ' The Finally block clears the references on both success and failure.
             dclsTrn = Nothing
@@ -108,7 +108,7 @@ Partial Public Class bDailyTransactions
             ochqpaid = Nothing
             oLcb = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteChequeNumberDetails", g_modName)
+            Throw LANVOVEXError(ex, "DeleteChequeNumberDetails", g_modName)
         End Try
         Return IsSuccess
     End Function
@@ -133,7 +133,7 @@ Partial Public Class bDailyTransactions
             End If
             Return blnResult
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidForIBITDeletion", g_modName)
+            Throw LANVOVEXError(ex, "IsValidForIBITDeletion", g_modName)
         End Try
     End Function
 
@@ -193,7 +193,7 @@ Partial Public Class bDailyTransactions
             ' every item succeeded.
             Return blnResult
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkDeletionTransferBatch", g_modName)
+            Throw LANVOVEXError(ex, "MarkDeletionTransferBatch", g_modName)
         End Try
     End Function
 
@@ -205,7 +205,7 @@ Partial Public Class bDailyTransactions
             ' The last two arguments are always passed as 0.
             Return dclsDailyTrans.GetListForTransferBatchDeletion(iInd, CDate(pTrnDate), pBranchId, pFromNode, pToNode, pFromBatchNo, pToBatchNo, 0, 0) 'Added column for Ho-Dll
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForTransferBatchDeletion", g_modName)
+            Throw LANVOVEXError(ex, "GetListForTransferBatchDeletion", g_modName)
         Finally
             dclsDailyTrans = Nothing
         End Try
@@ -261,7 +261,7 @@ Partial Public Class bDailyTransactions
             End If
             dclsDailyTrans = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteTransferBatch", g_modName)
+            Throw LANVOVEXError(ex, "DeleteTransferBatch", g_modName)
         End Try
     End Function
 
@@ -401,7 +401,7 @@ Partial Public Class bDailyTransactions
             End With
             oDep = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertDepositTransWithOldDepValues", g_modName)
+            Throw LANVOVEXError(ex, "InsertDepositTransWithOldDepValues", g_modName)
         End Try
     End Function
 #End Region

@@ -24,7 +24,7 @@ Partial Public Class bDailyTransactions
             Return l_DataTable
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToAuthoriseMICRData", g_modName)
+            Throw LANVOVEXError(ex, "GetListToAuthoriseMICRData", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -47,7 +47,7 @@ Partial Public Class bDailyTransactions
             End If
             l_bClgBanks = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "ValidBankCode", g_modName)
+            Throw LANVOVEXError(ex, "ValidBankCode", g_modName)
         End Try
 
     End Function
@@ -60,7 +60,7 @@ Partial Public Class bDailyTransactions
         Try
             l_DataTable = GetIwdClgListToUpdateChequeDate_Part(pBranchId, 0, 0, 0, 0)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetIwdClgListToUpdateChequeDate_Part", g_modName)
+            Throw LANVOVEXError(ex, "GetIwdClgListToUpdateChequeDate_Part", g_modName)
         End Try
         Return l_DataTable
     End Function
@@ -72,7 +72,7 @@ Partial Public Class bDailyTransactions
             l_DataTable = l_dDailyTransactions.GetIwdClgListToUpdateChequeDate_Part(pBranchId, pFromTrnNo, pToTrnNo, pFromAcType, pToAcType)
             l_dDailyTransactions = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetIwdClgListToUpdateChequeDate_Part", g_modName)
+            Throw LANVOVEXError(ex, "GetIwdClgListToUpdateChequeDate_Part", g_modName)
         End Try
         Return l_DataTable
     End Function
@@ -82,7 +82,7 @@ Partial Public Class bDailyTransactions
             UpdateChqDate_PartiForIwdClg = l_dDailyTransactions.UpdateChqDate_PartiForIwdClg(pBranchId, pTransList)
             l_dDailyTransactions = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateChqDate_PartiForIwdClg", g_modName)
+            Throw LANVOVEXError(ex, "UpdateChqDate_PartiForIwdClg", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -129,7 +129,7 @@ Partial Public Class bDailyTransactions
             l_rec = Nothing
             l_odStopPayment = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "IsChequeAlreadyStopPayed", g_modName)
+            Throw LANVOVEXError(ex, "IsChequeAlreadyStopPayed", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -154,7 +154,7 @@ Partial Public Class bDailyTransactions
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidPOCrossingType", g_modName)
+            Throw LANVOVEXError(ex, "IsValidPOCrossingType", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -202,7 +202,7 @@ Partial Public Class bDailyTransactions
                 End Select
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidMTTTFORTransfer", g_modName)
+            Throw LANVOVEXError(ex, "IsValidMTTTFORTransfer", g_modName)
         End Try
     End Function
     Public Function GetTotalMTTTIssueOrPaymentAmt(ByVal pMTTTInd As Short, ByVal pIssPayInd As Short, ByVal pBranchId As Integer) As Decimal
@@ -211,7 +211,7 @@ Partial Public Class bDailyTransactions
             GetTotalMTTTIssueOrPaymentAmt = l_odTransaction.GetTotalMTTTIssueOrPaymentAmt(pMTTTInd, pIssPayInd, pBranchId)
             l_odTransaction = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTotalMTTTIssueOrPaymentAmt", g_modName)
+            Throw LANVOVEXError(ex, "GetTotalMTTTIssueOrPaymentAmt", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -345,7 +345,7 @@ Partial Public Class bDailyTransactions
             End If
             l_loanDetails = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "setLoanRecValues", g_modName)
+            Throw LANVOVEXError(ex, "setLoanRecValues", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -406,7 +406,7 @@ Partial Public Class bDailyTransactions
             End If
             Return l_DataTable
         Catch ex As Exception
-            Throw VSTLError(ex, "GetStatementListForMultipleAc", g_modName)
+            Throw LANVOVEXError(ex, "GetStatementListForMultipleAc", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -426,7 +426,7 @@ Partial Public Class bDailyTransactions
             Return l_DataTable
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForOLTASTrns", g_modName)
+            Throw LANVOVEXError(ex, "GetListForOLTASTrns", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -531,7 +531,7 @@ Partial Public Class bDailyTransactions
             End If
             l_bTPPMaster = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidForTPPTrn", g_modName)
+            Throw LANVOVEXError(ex, "IsValidForTPPTrn", g_modName)
         End Try
     End Function
 

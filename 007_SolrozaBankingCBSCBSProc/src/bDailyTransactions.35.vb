@@ -11,7 +11,7 @@ Partial Public Class bDailyTransactions
 
     ''' <summary>
     ''' Writes one service tax log row per charge in ServiceTaxVoucherInfo. Returns True when there
-    ''' is nothing to log. Any failure is rethrown through VSTLError.
+    ''' is nothing to log. Any failure is rethrown through LANVOVEXError.
     ''' </summary>
     Private Function ApplyServiceTaxLog(ByVal pUpdateMode As EnumClass.DataUpdateEnum) As Boolean
         Try
@@ -70,7 +70,7 @@ Partial Public Class bDailyTransactions
             objsTaxApplyLog = Nothing
             Return True
         Catch Excp As Exception
-            Throw VSTLError(Excp, "ApplyServiceTaxLog", g_modName)
+            Throw LANVOVEXError(Excp, "ApplyServiceTaxLog", g_modName)
         End Try
     End Function
 
@@ -166,7 +166,7 @@ Partial Public Class bDailyTransactions
 
             Return decOrgTrnAmt
         Catch Excp As Exception
-            Throw VSTLError(Excp, "GetTransAmtConverToAcCurrency", g_modName)
+            Throw LANVOVEXError(Excp, "GetTransAmtConverToAcCurrency", g_modName)
         End Try
     End Function
 
@@ -275,7 +275,7 @@ Partial Public Class bDailyTransactions
             objCurrency = Nothing
             Return blnIssueFound
         Catch Excp As Exception
-            Throw VSTLError(Excp, "CheckNostroAcExists", g_modName)
+            Throw LANVOVEXError(Excp, "CheckNostroAcExists", g_modName)
         End Try
     End Function
 
@@ -452,7 +452,7 @@ Partial Public Class bDailyTransactions
             End If
             Return True
         Catch Excp As Exception
-            Throw VSTLError(Excp, "GenCrossCurrencyVouchers", g_modName)
+            Throw LANVOVEXError(Excp, "GenCrossCurrencyVouchers", g_modName)
         End Try
     End Function
 
@@ -504,7 +504,7 @@ Partial Public Class bDailyTransactions
                 Return True
             End If
         Catch Excp As Exception
-            Throw VSTLError(Excp, "GetRecordForView", g_modName)
+            Throw LANVOVEXError(Excp, "GetRecordForView", g_modName)
         End Try
     End Function
 
@@ -546,7 +546,7 @@ Partial Public Class bDailyTransactions
             TrnProcessType = TransProcessEnum.Slave
             Return InsertUpdateRecord(DataUpdateEnum.Insertion)
         Catch Excp As Exception
-            Throw VSTLError(Excp, "GenerateTellerAcEntry", g_modName)
+            Throw LANVOVEXError(Excp, "GenerateTellerAcEntry", g_modName)
         End Try
     End Function
 
@@ -555,7 +555,7 @@ Partial Public Class bDailyTransactions
             Dim ObjData As New Solroza.Banking.CBS.CBSData.dDailytransactions
             Return ObjData.CheckAnyTellerGLEntryFnd(pBranchId, pTrnDate)
         Catch Excp As Exception
-            Throw VSTLError(Excp, "CheckAnyTellerGLEntryFnd", g_modName)
+            Throw LANVOVEXError(Excp, "CheckAnyTellerGLEntryFnd", g_modName)
         End Try
     End Function
 
@@ -579,7 +579,7 @@ Partial Public Class bDailyTransactions
             End If
             objBankParameters = Nothing
         Catch Excp As Exception
-            Throw VSTLError(Excp, "GetTellerGLAcno", g_modName)
+            Throw LANVOVEXError(Excp, "GetTellerGLAcno", g_modName)
         End Try
     End Function
 

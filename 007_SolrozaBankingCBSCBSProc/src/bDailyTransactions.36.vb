@@ -139,7 +139,7 @@ Partial Public Class bDailyTransactions
             oTellerLimit = Nothing
         Catch ex As Exception
             ' On an exception the error is wrapped and thrown, so no Boolean is returned.
-            Throw VSTLError(ex, "isValidTellerGLEntry", g_modName)
+            Throw LANVOVEXError(ex, "isValidTellerGLEntry", g_modName)
         End Try
         Return plValid
     End Function
@@ -149,7 +149,7 @@ Partial Public Class bDailyTransactions
             odDailyTran = New dDailytransactions
             Return odDailyTran.GetTellerPosition(pBranchCode, PDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTellerPosition", g_modName)
+            Throw LANVOVEXError(ex, "GetTellerPosition", g_modName)
         Finally
             odDailyTran = Nothing
         End Try
@@ -185,7 +185,7 @@ Partial Public Class bDailyTransactions
             ' must test for Nothing.
             Return Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListBySpecificCriteria", g_modName)
+            Throw LANVOVEXError(ex, "GetListBySpecificCriteria", g_modName)
         End Try
     End Function
     Public Function GetListBasedOnSearchCriteria _
@@ -209,7 +209,7 @@ Partial Public Class bDailyTransactions
             ' Same rule as above: no rows gives Nothing.
             Return Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListBasedOnSearchCriteria", g_modName)
+            Throw LANVOVEXError(ex, "GetListBasedOnSearchCriteria", g_modName)
         End Try
     End Function
     Public Function GetFinalListForSearchCriteria _
@@ -232,7 +232,7 @@ Partial Public Class bDailyTransactions
             ' Same rule as above: no rows gives Nothing.
             Return Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFinalListForSearchCriteria", g_modName)
+            Throw LANVOVEXError(ex, "GetFinalListForSearchCriteria", g_modName)
         End Try
     End Function
 End Class

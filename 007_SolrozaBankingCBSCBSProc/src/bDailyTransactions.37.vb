@@ -580,8 +580,8 @@ Partial Public Class bDailyTransactions
             ' left unchanged where nothing is posted.
             Return True
         Catch ex As Exception
-            ' Every error is rethrown through VSTLError, tagged with this method's name.
-            Throw VSTLError(ex, "GenerateInterBranchTrans", g_modName)
+            ' Every error is rethrown through LANVOVEXError, tagged with this method's name.
+            Throw LANVOVEXError(ex, "GenerateInterBranchTrans", g_modName)
         End Try
     End Function
 

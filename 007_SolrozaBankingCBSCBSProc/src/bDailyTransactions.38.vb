@@ -32,7 +32,7 @@ Partial Public Class bDailyTransactions
             End If
             Return Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTransListByTDBatchNoForView", g_modName)
+            Throw LANVOVEXError(ex, "GetTransListByTDBatchNoForView", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -74,7 +74,7 @@ Partial Public Class bDailyTransactions
 
             Return blnRet
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckInterBrAcExists", g_modName)
+            Throw LANVOVEXError(ex, "CheckInterBrAcExists", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -114,7 +114,7 @@ Partial Public Class bDailyTransactions
             End If
             Return lngResult
         Catch ex As Exception
-            Throw VSTLError(ex, "isGLPLInterBranchAc", g_modName)
+            Throw LANVOVEXError(ex, "isGLPLInterBranchAc", g_modName)
         Finally
             objGLPL = Nothing
         End Try
@@ -161,7 +161,7 @@ Partial Public Class bDailyTransactions
             End If
             objGLPL = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "isValidGLPLAcForTrans", g_modName)
+            Throw LANVOVEXError(ex, "isValidGLPLAcForTrans", g_modName)
         End Try
 
     End Function
@@ -185,7 +185,7 @@ Partial Public Class bDailyTransactions
 
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "isValidForGLPLPassingLimit", g_modName)
+            Throw LANVOVEXError(ex, "isValidForGLPLPassingLimit", g_modName)
         End Try
     End Function
     Private Function isValidForForex() As Boolean
@@ -236,7 +236,7 @@ Partial Public Class bDailyTransactions
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "isValidForForex", g_modName)
+            Throw LANVOVEXError(ex, "isValidForForex", g_modName)
         End Try
 
     End Function
@@ -254,7 +254,7 @@ Partial Public Class bDailyTransactions
             End If
             Return Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetValidTransListForSprMarking", g_modName)
+            Throw LANVOVEXError(ex, "GetValidTransListForSprMarking", g_modName)
         End Try
     End Function
     Public Function UpdateSprDetailsForValidTrn(ByVal pBranchId As Integer, ByVal pTrnDate As Object, ByVal pAutoNo As Integer, ByVal pSpr As Integer, ByVal pAuthoNode As Integer) As Boolean
@@ -270,7 +270,7 @@ Partial Public Class bDailyTransactions
             End If
             ds = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateSprDetailsForValidTrn", g_modName)
+            Throw LANVOVEXError(ex, "UpdateSprDetailsForValidTrn", g_modName)
         End Try
     End Function
     Public Function UpdateSprDetailsForValidTrnWithTD(ByVal pBranchId As Integer, ByVal pTrnDate As Object, _
@@ -287,7 +287,7 @@ Partial Public Class bDailyTransactions
             End If
             ds = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateSprDetailsForValidTrnWithTD", g_modName)
+            Throw LANVOVEXError(ex, "UpdateSprDetailsForValidTrnWithTD", g_modName)
         End Try
     End Function
     Public Function IsPassingForValidTrn(ByVal pBranchId As Integer, ByVal pTrnDate As Object, ByVal pAutoNo As Integer, ByVal pSpr As Integer, ByVal pAuthoNode As Integer) As Boolean
@@ -329,7 +329,7 @@ Partial Public Class bDailyTransactions
             End If
             objUser = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "IsPassingForValidTrn", g_modName)
+            Throw LANVOVEXError(ex, "IsPassingForValidTrn", g_modName)
         End Try
     End Function
     Public Function UpdateParticularsForSpAuto(ByVal pAutoNo As Long, ByVal pTrnDate As Object, ByVal pBranchCode As Long, ByVal pNewParticulars As String, ByVal pNode As Integer, ByVal pOpr As Integer, ByVal pWorkigDate As Date) As Boolean
@@ -364,7 +364,7 @@ Partial Public Class bDailyTransactions
 
             ds = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateParticularsForSpAuto", g_modName)
+            Throw LANVOVEXError(ex, "UpdateParticularsForSpAuto", g_modName)
         End Try
     End Function
 
@@ -384,7 +384,7 @@ Partial Public Class bDailyTransactions
                 Return bResult
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMultiAutho", g_modName)
+            Throw LANVOVEXError(ex, "GetMultiAutho", g_modName)
         End Try
         Return bResult
     End Function
@@ -517,7 +517,7 @@ Partial Public Class bDailyTransactions
             dTable = Nothing
             SetInterBrOrgAcDetails = True
         Catch ex As Exception
-            Throw VSTLError(ex, "SetInterBrOrgAcDetails", "bDailyTransactions")
+            Throw LANVOVEXError(ex, "SetInterBrOrgAcDetails", "bDailyTransactions")
         End Try
     End Function
 

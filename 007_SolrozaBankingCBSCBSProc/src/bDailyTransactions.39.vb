@@ -116,7 +116,7 @@ Partial Public Class bDailyTransactions
 			IsValidPointerTrans = RetVal
 			Exit Function
 		Catch ex As Exception
-			Throw (basGen.VSTLError(ex, "IsValidPointerTrans", g_modName))
+			Throw (basGen.LANVOVEXError(ex, "IsValidPointerTrans", g_modName))
 		End Try
 	End Function
 	
@@ -187,7 +187,7 @@ Partial Public Class bDailyTransactions
 				End With
 			End If
 		Catch ex As Exception
-			Throw (basGen.VSTLError(ex, "GetPointerTrn", g_modName))
+			Throw (basGen.LANVOVEXError(ex, "GetPointerTrn", g_modName))
 		End Try
 	End Function
 	
@@ -202,7 +202,7 @@ Partial Public Class bDailyTransactions
 			Return True
 			
 		Catch ex As Exception
-			Throw (basGen.VSTLError(ex, "UpdateRecMarkInIntMst", g_modName))
+			Throw (basGen.LANVOVEXError(ex, "UpdateRecMarkInIntMst", g_modName))
 		Finally
 			objInterestMaster = Nothing
 			TblTrnType = Nothing
@@ -216,7 +216,7 @@ Partial Public Class bDailyTransactions
 			' CInt throws OverflowException for any value outside the Integer range.
 			Return (ObjDb.DeleteTrans(CInt(pTransactionCode), CInt(pBrCode), CInt(pTDBatchNumber), pTrnDate))
 		Catch ex As Exception
-			Throw (basGen.VSTLError(ex, "DeletePointerTrans", g_modName))
+			Throw (basGen.LANVOVEXError(ex, "DeletePointerTrans", g_modName))
 		End Try
 	End Function
 	
@@ -300,7 +300,7 @@ Partial Public Class bDailyTransactions
 			ObjDb = Nothing
 			dtbl = Nothing
 		Catch ex As Exception
-			Throw (basGen.VSTLError(ex, "IsValidForStaffTrn", g_modName))
+			Throw (basGen.LANVOVEXError(ex, "IsValidForStaffTrn", g_modName))
 		End Try
 	End Function
 
@@ -359,7 +359,7 @@ Partial Public Class bDailyTransactions
 
             Return True
         Catch ex As Exception
-            Throw (basGen.VSTLError(ex, "isValidThirdPartyTransfer", g_modName))
+            Throw (basGen.LANVOVEXError(ex, "isValidThirdPartyTransfer", g_modName))
         Finally
             dTbl = Nothing
             objDB = Nothing
@@ -372,7 +372,7 @@ Partial Public Class bDailyTransactions
 		Try
 			Return ObjDb.GetListForForexPayment(pBranchCode, pAcNo)			
 		Catch ex As Exception
-			Throw (basGen.VSTLError(ex, "GetListForForexPayment", g_modName))
+			Throw (basGen.LANVOVEXError(ex, "GetListForForexPayment", g_modName))
 		End Try
     End Function
 	
@@ -382,7 +382,7 @@ Partial Public Class bDailyTransactions
 		Try
 			Return (ObjDb.UpdatePrintedPassBookFlag_Forex(pBranchCode, pTrnDate, pAutoNo))
 		Catch ex As Exception
-			Throw (basGen.VSTLError(ex, "UpdatePrintedPassBookFlag_Forex", g_modName))
+			Throw (basGen.LANVOVEXError(ex, "UpdatePrintedPassBookFlag_Forex", g_modName))
 		End Try
 	End Function
 	
@@ -392,7 +392,7 @@ Partial Public Class bDailyTransactions
 		Try
 			Return ObjDb.MarkPrintedFlagFromForex_Payment(pAutoNos)
 		Catch ex As Exception
-			Throw (basGen.VSTLError(ex, "MarkPrintedFlagFromForex_Payment", g_modName))
+			Throw (basGen.LANVOVEXError(ex, "MarkPrintedFlagFromForex_Payment", g_modName))
 		End Try
 	End Function
 

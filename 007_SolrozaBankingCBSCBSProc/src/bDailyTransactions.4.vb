@@ -104,7 +104,7 @@ Partial Public Class bDailyTransactions
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FilleRS", g_modName)
+            Throw LANVOVEXError(ex, "FilleRS", g_modName)
 
         End Try
     End Sub
@@ -130,7 +130,7 @@ Partial Public Class bDailyTransactions
         Try
             rs = New Solroza.Banking.CBS.CBSData.dDailytransactions
             ' CDate throws if pTrnDate cannot be converted, and the error is rethrown through
-            ' VSTLError.
+            ' LANVOVEXError.
             rsMain = rs.GetRecordFromMonthly(pBranchId, CDate(pTrnDate), pAuto, "")
             If rsMain.Rows.Count <> 0 Then
                 FillProperties()
@@ -139,7 +139,7 @@ Partial Public Class bDailyTransactions
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordFromMonthly", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordFromMonthly", g_modName)
  
         Finally
             rs = Nothing
@@ -282,7 +282,7 @@ Partial Public Class bDailyTransactions
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             rs = Nothing
  
@@ -302,7 +302,7 @@ Partial Public Class bDailyTransactions
         Try
             Return GetRecord(BranchID, TDate, AutoID, Nothing, pWorkingDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -338,7 +338,7 @@ Partial Public Class bDailyTransactions
             If mvarTransactionCode = 0 Then mvarTransactionCode = mvarBranchCode
         
         Catch ex As Exception
-            Throw VSTLError(ex, "AssignScrollID", g_modName)
+            Throw LANVOVEXError(ex, "AssignScrollID", g_modName)
 
         Finally
             rs = Nothing

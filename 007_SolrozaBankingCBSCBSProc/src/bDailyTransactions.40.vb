@@ -63,7 +63,7 @@ Partial Public Class bDailyTransactions
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "AddRecToTDSMaster", g_modName)
+            Throw LANVOVEXError(ex, "AddRecToTDSMaster", g_modName)
         End Try
     End Function
 

@@ -1626,7 +1626,7 @@ SaveTransExit:
         Catch ex As Exception
             ' Any failure is wrapped with the method name and rethrown. Legs already inserted
             ' before the failure are not reversed anywhere in this method.
-            Throw VSTLError(ex, "SaveDepositTransactionForOverdue", g_modName)
+            Throw LANVOVEXError(ex, "SaveDepositTransactionForOverdue", g_modName)
         End Try
 
     End Function

@@ -41,7 +41,7 @@ Partial Public Class bDailyTransactions : Inherits BusinessCommon : Implements I
             objTransaction = New dDailytransactions
             Return objTransaction.GetListToMarkSuspiciousTrans(pBrCode, pTrnType, pCrDr, pFromAmount, pToAmount, pWorkingDate, pTrnDate, pAcBaseTypes, pCustID, pAcno)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToMarkSuspiciousTrans", g_modName)
+            Throw LANVOVEXError(ex, "GetListToMarkSuspiciousTrans", g_modName)
         Finally
             objTransaction = Nothing
         End Try
@@ -52,7 +52,7 @@ Partial Public Class bDailyTransactions : Inherits BusinessCommon : Implements I
             ' No branch is passed here, unlike GetPensionPayment.
             Return NRDTransactions.GetRecordByDailyAuto(TrnAuto, TrnDate, Nothing)
         Catch ex As Exception
-            Throw VSTLError(ex, "getNRDTransaction", g_modName)
+            Throw LANVOVEXError(ex, "getNRDTransaction", g_modName)
         End Try
 
     End Function
@@ -60,7 +60,7 @@ Partial Public Class bDailyTransactions : Inherits BusinessCommon : Implements I
         Try
             Return PensionPayment.GetRecordByDailyAuto(TrnAuto, TrnDate, BranchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPensionPayment", g_modName)
+            Throw LANVOVEXError(ex, "GetPensionPayment", g_modName)
         End Try
     End Function
     'Find out NRD Transactions
@@ -87,7 +87,7 @@ Partial Public Class bDailyTransactions : Inherits BusinessCommon : Implements I
                 End With
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateNRDtransactions", g_modName)
+            Throw LANVOVEXError(ex, "UpdateNRDtransactions", g_modName)
         End Try
     End Function
 
@@ -187,7 +187,7 @@ Partial Public Class bDailyTransactions : Inherits BusinessCommon : Implements I
             End With
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateCrossCCyEntryInTrnSpl", g_modName)
+            Throw LANVOVEXError(ex, "UpdateCrossCCyEntryInTrnSpl", g_modName)
         Finally
             objTrnSpl = Nothing
         End Try
@@ -207,7 +207,7 @@ Partial Public Class bDailyTransactions : Inherits BusinessCommon : Implements I
                     pcl = .Particulars
 
                     ' Needs at least two parts. Text without "|" throws on lines(1), and the error
-                    ' is wrapped by VSTLError.
+                    ' is wrapped by LANVOVEXError.
                     lines = pcl.Split(CChar("|"))
                     poutTrnBuyRate = CDec(lines(0))
                     poutTrnSellRate = CDec(lines(1))
@@ -216,7 +216,7 @@ Partial Public Class bDailyTransactions : Inherits BusinessCommon : Implements I
             End With
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCrossCCyBuyAndSellRate", g_modName)
+            Throw LANVOVEXError(ex, "GetCrossCCyBuyAndSellRate", g_modName)
         Finally
             objTrnSpl = Nothing
         End Try
@@ -251,7 +251,7 @@ Partial Public Class bDailyTransactions : Inherits BusinessCommon : Implements I
             End If
             objTrnAdvanceDetails = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateAdvanceTransactions", g_modName)
+            Throw LANVOVEXError(ex, "UpdateAdvanceTransactions", g_modName)
         End Try
     End Function
 
@@ -279,7 +279,7 @@ Partial Public Class bDailyTransactions : Inherits BusinessCommon : Implements I
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IBEntryAllowedForUser", g_modName)
+            Throw LANVOVEXError(ex, "IBEntryAllowedForUser", g_modName)
         Finally
             clsPassLvl = Nothing
         End Try
@@ -298,7 +298,7 @@ Partial Public Class bDailyTransactions : Inherits BusinessCommon : Implements I
             End If
             objAcTypeBr = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "IsPassbookPrintingAllow", g_modName)
+            Throw LANVOVEXError(ex, "IsPassbookPrintingAllow", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -314,7 +314,7 @@ Partial Public Class bDailyTransactions : Inherits BusinessCommon : Implements I
             GetDailyAutoByTDBatchAndVoucherType = objTransaction.GetDailyAutoByTDBatchAndVoucherType(intTDBatchNumber, vouchertype, tAuthoStat, OnlyDeletedRecords)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDailyAutoByTDBatchAndVoucherType", g_modName)
+            Throw LANVOVEXError(ex, "GetDailyAutoByTDBatchAndVoucherType", g_modName)
         Finally
             objTransaction = Nothing
         End Try
@@ -394,7 +394,7 @@ Partial Public Class bDailyTransactions : Inherits BusinessCommon : Implements I
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateTrnCrossCurrencyEntries", g_modName)
+            Throw LANVOVEXError(ex, "GenerateTrnCrossCurrencyEntries", g_modName)
         Finally
             objTrnCrossCCy = Nothing
         End Try
@@ -422,7 +422,7 @@ Partial Public Class bDailyTransactions : Inherits BusinessCommon : Implements I
             End If
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTrnCrossCurrencyDetails", g_modName)
+            Throw LANVOVEXError(ex, "GetTrnCrossCurrencyDetails", g_modName)
         Finally
             objTrnCCy = Nothing
         End Try
@@ -439,7 +439,7 @@ Partial Public Class bDailyTransactions : Inherits BusinessCommon : Implements I
             Return CustPISTrans.GetRecord(BranchCode, TrnDate, TrnAuto)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCustPISTrans", g_modName)
+            Throw LANVOVEXError(ex, "GetCustPISTrans", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -453,7 +453,7 @@ Partial Public Class bDailyTransactions : Inherits BusinessCommon : Implements I
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPtrCommissionPLAcno", g_modName)
+            Throw LANVOVEXError(ex, "GetPtrCommissionPLAcno", g_modName)
         Finally
             objCCY = Nothing
         End Try
@@ -473,7 +473,7 @@ Partial Public Class bDailyTransactions : Inherits BusinessCommon : Implements I
                 ValidateChequeNumber = IsValidChequeDate(0)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "ValidateChequeNumber", g_modName)
+            Throw LANVOVEXError(ex, "ValidateChequeNumber", g_modName)
         End Try
     End Function
 
@@ -587,7 +587,7 @@ Partial Public Class bDailyTransactions : Inherits BusinessCommon : Implements I
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckAndGenerateTODEntryAtInterestApply", g_modName)
+            Throw LANVOVEXError(ex, "CheckAndGenerateTODEntryAtInterestApply", g_modName)
         End Try
     End Function
 
@@ -604,7 +604,7 @@ Partial Public Class bDailyTransactions : Inherits BusinessCommon : Implements I
 
             CPCSTrn.CPCSBills.GetRecord(CPCSTrn.CPCSAuto)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCPCSTrans", g_modName)
+            Throw LANVOVEXError(ex, "GetCPCSTrans", g_modName)
         End Try
         Return bOK
     End Function
@@ -627,7 +627,7 @@ Partial Public Class bDailyTransactions : Inherits BusinessCommon : Implements I
                 Return CPCSTrn.InsertUpdateRecord(UpdateMode)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateCPCSTrans", g_modName)
+            Throw LANVOVEXError(ex, "UpdateCPCSTrans", g_modName)
         End Try
     End Function
 #End Region

@@ -83,7 +83,7 @@ Partial Public Class bDailyTransactions
             Return mvarIsValid
 
         Catch ex As Exception
-            Throw VSTLError(ex, methodName, g_modName)
+            Throw LANVOVEXError(ex, methodName, g_modName)
         Finally
             cpcsObj = Nothing
             cpcsAcNoMap = Nothing
@@ -278,7 +278,7 @@ Partial Public Class bDailyTransactions
             Return mvarIsSuccessfull
 
         Catch ex As Exception
-            Throw VSTLError(ex, methodName, g_modName)
+            Throw LANVOVEXError(ex, methodName, g_modName)
         Finally
             cpcstrn = Nothing
             cpcsObj = Nothing
@@ -396,7 +396,7 @@ Partial Public Class bDailyTransactions
             Return mvarIsSuccess
 
         Catch ex As Exception
-            Throw VSTLError(ex, methodName, g_modName)
+            Throw LANVOVEXError(ex, methodName, g_modName)
         Finally
             dailyTrns = Nothing
         End Try
@@ -489,7 +489,7 @@ Partial Public Class bDailyTransactions
             Return mvarIsValid
 
         Catch ex As Exception
-            Throw VSTLError(ex, methodName, g_modName)
+            Throw LANVOVEXError(ex, methodName, g_modName)
         Finally
             cpcsObj = Nothing
             cpcsAcNoMap = Nothing
@@ -595,7 +595,7 @@ Partial Public Class bDailyTransactions
             Return (mvarReturnReasons)
 
         Catch ex As Exception
-            Throw VSTLError(ex, methodName, g_modName)
+            Throw LANVOVEXError(ex, methodName, g_modName)
         End Try
     End Function
 End Class

@@ -183,7 +183,7 @@ Partial Public Class bDailyTransactions
                 ErrorStr = ErrorString
             End If
 
-        Catch ex As Exception : Throw VSTLError(ex, "InsertUpdateBackDatedTrn", g_modName)
+        Catch ex As Exception : Throw LANVOVEXError(ex, "InsertUpdateBackDatedTrn", g_modName)
         Finally : objTransactions = Nothing
         End Try
 
@@ -246,7 +246,7 @@ Partial Public Class bDailyTransactions
                 Next
             End If
 
-        Catch ex As Exception : Throw VSTLError(ex, "GetStatementListForMultipleAcForBalGroup", g_modName)
+        Catch ex As Exception : Throw LANVOVEXError(ex, "GetStatementListForMultipleAcForBalGroup", g_modName)
         Finally : objDailyTrn = Nothing
         End Try
 
@@ -402,7 +402,7 @@ Partial Public Class bDailyTransactions
 
 
             Return True
-        Catch ex As Exception : Throw VSTLError(ex, "GenerateDailyDepoPaymentCommVouchers", g_modName)
+        Catch ex As Exception : Throw LANVOVEXError(ex, "GenerateDailyDepoPaymentCommVouchers", g_modName)
         Finally
             objDailyAgent = Nothing
             objDailyDeposBookingRules = Nothing
@@ -502,7 +502,7 @@ Partial Public Class bDailyTransactions
                 Return True
             End If
 
-        Catch ex As Exception : Throw VSTLError(ex, "UpdateTrnSplForMOF", g_modName)
+        Catch ex As Exception : Throw LANVOVEXError(ex, "UpdateTrnSplForMOF", g_modName)
         End Try
 
     End Function
@@ -519,7 +519,7 @@ Partial Public Class bDailyTransactions
             Return objTrnSpl.InsertUpdateTrnPurposeDetails(pUpdateMode, mvarAuto, mvarTrnDate, _
                                 mvarBranchCode, PurposeCode, BankRefNo, mvarTDBatchNumber, mvarScrollID)
 
-        Catch ex As Exception : Throw VSTLError(ex, "UpdateTrnPurposeDetails", g_modName)
+        Catch ex As Exception : Throw LANVOVEXError(ex, "UpdateTrnPurposeDetails", g_modName)
         End Try
     End Function
 

@@ -87,7 +87,7 @@ Partial Public Class bDailyTransactions
         Catch ex As Exception
             ' Rethrows with the method and module names attached. Nothing is swallowed, so a
             ' failed insert reaches the caller as an exception, not as False.
-            Throw VSTLError(ex, "GenerateDailyDepoPaymentChargesVouchers", g_modName)
+            Throw LANVOVEXError(ex, "GenerateDailyDepoPaymentChargesVouchers", g_modName)
         Finally
             ' Runs on every Exit Function inside the Try as well as on exceptions.
             clsDailyTrans = Nothing
@@ -166,7 +166,7 @@ Partial Public Class bDailyTransactions
             GenerateDailyDepoPaymentPenaltyChargesVouchers = True
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateDailyDepoPaymentPenaltyChargesVouchers", g_modName)
+            Throw LANVOVEXError(ex, "GenerateDailyDepoPaymentPenaltyChargesVouchers", g_modName)
         Finally
             clsDailyTrans = Nothing
         End Try
@@ -238,7 +238,7 @@ Partial Public Class bDailyTransactions
             GenerateDailyDepoPaymentStationaryChargesVouchers = True
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateDailyDepoPaymentStationaryChargesVouchers", g_modName)
+            Throw LANVOVEXError(ex, "GenerateDailyDepoPaymentStationaryChargesVouchers", g_modName)
         Finally
             clsDailyTrans = Nothing
         End Try

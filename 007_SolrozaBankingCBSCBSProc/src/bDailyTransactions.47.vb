@@ -45,13 +45,13 @@ Partial Public Class bDailyTransactions
             End With
             Return mReturn
         Catch ex As Exception
-            Throw VSTLError(ex, conProcName, g_modName)
+            Throw LANVOVEXError(ex, conProcName, g_modName)
         End Try
 
     End Function
 
     ''' <summary>
-    ''' Passes straight to the data layer, and any error is wrapped by VSTLError with this
+    ''' Passes straight to the data layer, and any error is wrapped by LANVOVEXError with this
     ''' procedure's name.
     ''' </summary>
     Public Function GetLoanDisbursementList(ByVal acNo As Long, ByVal trnAuto As Long, ByVal branchCode As Integer, ByVal trnDate As DateTime) As DataTable
@@ -60,7 +60,7 @@ Partial Public Class bDailyTransactions
         Try
             Return objDaily.GetLoanDisbursementList(acNo, trnAuto, branchCode, trnDate)
         Catch ex As Exception
-            Throw VSTLError(ex, conProcName, g_modName)
+            Throw LANVOVEXError(ex, conProcName, g_modName)
         Finally
             objDaily = Nothing
         End Try
@@ -138,7 +138,7 @@ Partial Public Class bDailyTransactions
             objDaily.mvarCurrencyRate = mvarCurrencyRate
             objDaily.mvarCurrencyAmount = mvarCurrencyAmount
         Catch ex As Exception
-            Throw VSTLError(ex, conProcName, g_modName)
+            Throw LANVOVEXError(ex, conProcName, g_modName)
         End Try
 
     End Sub
@@ -241,7 +241,7 @@ Partial Public Class bDailyTransactions
                 End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, conProcName, g_modName)
+            Throw LANVOVEXError(ex, conProcName, g_modName)
         Finally
             ' The reused posting object is disposed even when a posting throws.
             If Not mDailytransaction Is Nothing Then
@@ -259,7 +259,7 @@ Partial Public Class bDailyTransactions
             objODailyTrans = New dDailytransactions
             objODailyTrans.UpdateValidTransactions(iRecNo, iSupervisor)
         Catch ex As Exception
-            Throw VSTLError(ex, conProcName, g_modName)
+            Throw LANVOVEXError(ex, conProcName, g_modName)
         Finally
             objODailyTrans = Nothing
         End Try
@@ -314,7 +314,7 @@ Partial Public Class bDailyTransactions
             Return mPost
         Catch ex As Exception
             PassRejectBackDatedTrn = False
-            Throw VSTLError(ex, conProcName, g_modName)
+            Throw LANVOVEXError(ex, conProcName, g_modName)
         Finally
             objDaily = Nothing
         End Try
@@ -364,7 +364,7 @@ Partial Public Class bDailyTransactions
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, conProcName, g_modName)
+            Throw LANVOVEXError(ex, conProcName, g_modName)
         End Try
         Return mReturn
     End Function
@@ -675,7 +675,7 @@ Partial Public Class bDailyTransactions
             Return isValidAccount
 
         Catch ex As Exception
-            Throw VSTLError(ex, conProcName, g_modName)
+            Throw LANVOVEXError(ex, conProcName, g_modName)
         End Try
 
     End Function

@@ -318,7 +318,7 @@ Partial Public Class bDailyTransactions
         Catch ex As Exception
             ' Every failure is rethrown wrapped with the method and module name, so an exception
             ' never turns into a False return.
-            Throw VSTLError(ex, "IsValidForBalanceShortForCharges", g_modName)
+            Throw LANVOVEXError(ex, "IsValidForBalanceShortForCharges", g_modName)
         Finally
             accountTypeRec = Nothing
             oCPCSBills = Nothing
@@ -346,7 +346,7 @@ Partial Public Class bDailyTransactions
             End Select
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidDebitsForChg", g_modName)
+            Throw LANVOVEXError(ex, "IsValidDebitsForChg", g_modName)
         End Try
     End Function
 
@@ -365,7 +365,7 @@ Partial Public Class bDailyTransactions
 
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidCustomer", g_modName)
+            Throw LANVOVEXError(ex, "IsValidCustomer", g_modName)
         Finally
             customer = Nothing
         End Try
@@ -390,7 +390,7 @@ Partial Public Class bDailyTransactions
 
             Return decAmt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTodaysCashDeposit", g_modName)
+            Throw LANVOVEXError(ex, "GetTodaysCashDeposit", g_modName)
         Finally
             If dtDailyTrans IsNot Nothing Then
                 dtDailyTrans.Rows.Clear()
@@ -532,7 +532,7 @@ Partial Public Class bDailyTransactions
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateOtherVouchers", g_modName)
+            Throw LANVOVEXError(ex, "GenerateOtherVouchers", g_modName)
         Finally
             oAgent = Nothing
             oDailyVch = Nothing
@@ -569,7 +569,7 @@ Partial Public Class bDailyTransactions
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsBranchCashExceedsLimit", g_modName)
+            Throw LANVOVEXError(ex, "IsBranchCashExceedsLimit", g_modName)
         Finally
             objBrLimit = Nothing
             If dtLimitChk IsNot Nothing Then
@@ -590,7 +590,7 @@ Partial Public Class bDailyTransactions
 
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateIntRecForEMI", g_modName)
+            Throw LANVOVEXError(ex, "GenerateIntRecForEMI", g_modName)
         End Try
     End Function
 
@@ -600,7 +600,7 @@ Partial Public Class bDailyTransactions
             objDailyTran = New dDailytransactions
             objDailyTran.updateForwardintChqDetailsByDepAcno(pTrnDate, pAcno, pChequeNo, pOpr, pDepno)
         Catch ex As Exception
-            Throw VSTLError(ex, "updateForwardintChqDetailsByDepAcno", g_modName)
+            Throw LANVOVEXError(ex, "updateForwardintChqDetailsByDepAcno", g_modName)
         End Try
     End Function
 
@@ -618,7 +618,7 @@ Partial Public Class bDailyTransactions
             Return bActypeInfo.PremPtyRecPLAc
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPrematurePLacForDailyDeposit", g_modName)
+            Throw LANVOVEXError(ex, "GetPrematurePLacForDailyDeposit", g_modName)
         Finally
             bActypeInfo = Nothing
         End Try

@@ -307,7 +307,7 @@ Partial Public Class bDailyTransactions
 
         Catch ex As Exception
             ' Exceptions are rethrown wrapped with the method and module name.
-            Throw VSTLError(ex, "IsValidForBalanceShortCharges", g_modName)
+            Throw LANVOVEXError(ex, "IsValidForBalanceShortCharges", g_modName)
         Finally
             MyAcType = Nothing
             cPCPSBills = Nothing
@@ -325,7 +325,7 @@ Partial Public Class bDailyTransactions
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCustomerHavingAnyDue", g_modName)
+            Throw LANVOVEXError(ex, "GetCustomerHavingAnyDue", g_modName)
         Finally
             objDlytrn = Nothing
         End Try
@@ -336,7 +336,7 @@ Partial Public Class bDailyTransactions
         Try
             Return objDlytrn.GetMarginAmountForRefAcno(pRefAcNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMarginAmountForRefAcno", g_modName)
+            Throw LANVOVEXError(ex, "GetMarginAmountForRefAcno", g_modName)
         Finally
             objDlytrn = Nothing
         End Try
@@ -372,7 +372,7 @@ Partial Public Class bDailyTransactions
             End If
             objAcType = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "isTrnValidForCASHLimit", g_modName)
+            Throw LANVOVEXError(ex, "isTrnValidForCASHLimit", g_modName)
         End Try
     End Function
 
@@ -436,7 +436,7 @@ Partial Public Class bDailyTransactions
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckInterBranchTrnLimit", g_modName)
+            Throw LANVOVEXError(ex, "CheckInterBranchTrnLimit", g_modName)
         Finally
             mAcTypeObj = Nothing
             mDailyTrnObj = Nothing

@@ -333,7 +333,7 @@ ValidationEnd:
                 WarningMessages = ""
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -357,7 +357,7 @@ ValidationEnd:
                 bUserTrnLimit = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidFunction", g_modName)
+            Throw LANVOVEXError(ex, "IsValidFunction", g_modName)
         End Try
     End Function
 
@@ -534,7 +534,7 @@ ValidationForBranch:
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "isValidGeneral", g_modName)
+            Throw LANVOVEXError(ex, "isValidGeneral", g_modName)
         Finally
             bBankParam = Nothing
         End Try

@@ -1059,7 +1059,7 @@ Partial Public Class bDailyTransactions
             ' The exception is wrapped and thrown again, so TrnInvalid is not reached and the
             ' caller gets the exception instead of a result.
             blnValidAc = False
-            Throw VSTLError(excep, "IsValidAccount", g_modName)
+            Throw LANVOVEXError(excep, "IsValidAccount", g_modName)
         End Try
 ' Every early exit lands here. All of them clear blnValidAc first, except the exchange transaction
 ' exit, which keeps the result so far.

@@ -75,7 +75,7 @@ Partial Public Class bDailyTransactions
 
         Catch ex As Exception
             'ErrorPoint
-            Throw VSTLError(ex, ProcName, g_modName)
+            Throw LANVOVEXError(ex, ProcName, g_modName)
         End Try
         Return retValue
     End Function
@@ -123,7 +123,7 @@ Partial Public Class bDailyTransactions
 
         Catch ex As Exception
             'ErrorPoint
-            Throw VSTLError(ex, ProcName, g_modName)
+            Throw LANVOVEXError(ex, ProcName, g_modName)
         Finally
             impData = Nothing
             myOffLimit = Nothing
@@ -158,7 +158,7 @@ Partial Public Class bDailyTransactions
 
         Catch ex As Exception
             'ErrorPoint
-            Throw VSTLError(ex, ProcName, g_modName)
+            Throw LANVOVEXError(ex, ProcName, g_modName)
         Finally
             bbm = Nothing
         End Try
@@ -186,7 +186,7 @@ Partial Public Class bDailyTransactions
 
         Catch ex As Exception
             'ErrorPoint
-            Throw VSTLError(ex, ProcName, g_modName)
+            Throw LANVOVEXError(ex, ProcName, g_modName)
         Finally
             cData = Nothing
         End Try
@@ -401,7 +401,7 @@ Partial Public Class bDailyTransactions
 
         Catch ex As Exception
             'ErrorPoint
-            Throw VSTLError(ex, ProcName, g_modName)
+            Throw LANVOVEXError(ex, ProcName, g_modName)
         End Try
         Return retValue
     End Function

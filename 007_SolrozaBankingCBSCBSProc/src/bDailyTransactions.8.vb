@@ -120,7 +120,7 @@ Partial Public Class bDailyTransactions
 			
 			Exit Function
 		Catch excep As Exception
-			Throw VSTLError(excep, "IsValidIntMatDistributionPct", g_modName)
+			Throw LANVOVEXError(excep, "IsValidIntMatDistributionPct", g_modName)
 		Finally
 			'UPGRADE_NOTE: Object AcDetails may not be destroyed until it is garbage collected. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6E35BFF6-CD74-4B09-9689-3E1A43DF8969"'
 			AcDetails = Nothing
@@ -198,7 +198,7 @@ Partial Public Class bDailyTransactions
 			End If
 			IsValidForPartWithdrawal = result
 		Catch excep As Exception
-			Throw VSTLError(excep, "IsValidForPartWithdrawal", g_modName)
+			Throw LANVOVEXError(excep, "IsValidForPartWithdrawal", g_modName)
 		End Try
 	End Function
 	
@@ -323,7 +323,7 @@ Partial Public Class bDailyTransactions
 						End If
 						
 						' CDate throws if mvarTrnDate does not hold a date, and the error is
-						' rethrown through VSTLError. On the first of a month the count is taken
+						' rethrown through LANVOVEXError. On the first of a month the count is taken
 						' for the transaction date, otherwise for the day before.
 						If CDate(mvarTrnDate).Day = 1 Then
 							ChkVal = TodaysDebitRecord.GetTotalDebitRecInMonth(myAccount.AcNo, mvarTrnDate)
@@ -378,7 +378,7 @@ Partial Public Class bDailyTransactions
 			
 			
 		Catch excep As Exception
-			Throw VSTLError(excep, "IsValidDebits", g_modName)
+			Throw LANVOVEXError(excep, "IsValidDebits", g_modName)
 		Finally
 			'UPGRADE_NOTE: Object TodaysDebitRecord may not be destroyed until it is garbage collected. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6E35BFF6-CD74-4B09-9689-3E1A43DF8969"'
 			TodaysDebitRecord = Nothing

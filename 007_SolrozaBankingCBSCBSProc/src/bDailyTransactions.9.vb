@@ -253,8 +253,8 @@ wteltevia:
                 End If
             End If
         Catch ex As Exception
-            ' Exceptions are rethrown through VSTLError with the method name and g_modName.
-            Throw VSTLError(ex, "IsValidDebitsCash", g_modName)
+            ' Exceptions are rethrown through LANVOVEXError with the method name and g_modName.
+            Throw LANVOVEXError(ex, "IsValidDebitsCash", g_modName)
 
         End Try
     End Function
@@ -377,7 +377,7 @@ wteltevia:
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidDebitsTransfer", g_modName)
+            Throw LANVOVEXError(ex, "IsValidDebitsTransfer", g_modName)
         End Try
     End Function
 
@@ -476,7 +476,7 @@ wteltevia:
             End Select
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidDebitsClearing", g_modName)
+            Throw LANVOVEXError(ex, "IsValidDebitsClearing", g_modName)
         Finally
             bBranchMasterRecord = Nothing
         End Try
@@ -540,7 +540,7 @@ wteltevia:
             ' Reached only when the branch lookup passed or the branch does not need a bank code.
             IsValidForInwardReturn = True
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidForInwardReturn", g_modName)
+            Throw LANVOVEXError(ex, "IsValidForInwardReturn", g_modName)
         Finally
             bClearingBanksRecord = Nothing
             bClearingBranchesRecord = Nothing
@@ -585,7 +585,7 @@ wteltevia:
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidChequeDate", g_modName)
+            Throw LANVOVEXError(ex, "IsValidChequeDate", g_modName)
         End Try
     End Function
 End Class

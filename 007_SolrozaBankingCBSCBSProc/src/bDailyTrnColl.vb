@@ -70,7 +70,7 @@ Public Class bDailyTrnColl
 
             Add = True
         Catch ex As Exception
-            Throw VSTLError(ex, "Add", g_modName)
+            Throw LANVOVEXError(ex, "Add", g_modName)
         End Try
     End Function
 
@@ -90,7 +90,7 @@ Public Class bDailyTrnColl
                 Next
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveContents", g_modName)
+            Throw LANVOVEXError(ex, "RemoveContents", g_modName)
         End Try
     End Sub
 
@@ -105,7 +105,7 @@ Public Class bDailyTrnColl
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecords", g_modName)
+            Throw LANVOVEXError(ex, "GetRecords", g_modName)
         End Try
     End Function
 
@@ -133,7 +133,7 @@ Public Class bDailyTrnColl
             Next I
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillCollection", g_modName)
+            Throw LANVOVEXError(ex, "FillCollection", g_modName)
         End Try
     End Sub
 

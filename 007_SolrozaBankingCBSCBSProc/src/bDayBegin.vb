@@ -56,7 +56,7 @@ Public Class bDayBegin
     End Property
     ''' <summary>
     ''' Returns True only when every step finishes. pCurrentDate receives the new working date
-    ''' and pPreviousDate the old one. Exceptions are rethrown wrapped by VSTLError.
+    ''' and pPreviousDate the old one. Exceptions are rethrown wrapped by LANVOVEXError.
     ''' </summary>
     Public Function DayBegin(ByRef pCurrentDate As Date, ByRef pPreviousDate As Date) As Boolean
         Try
@@ -283,7 +283,7 @@ Public Class bDayBegin
             DayBegin = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "DayBegin", g_modName)
+            Throw LANVOVEXError(ex, "DayBegin", g_modName)
         End Try
     End Function
     Private Function CheckDayEndStatus() As Boolean
@@ -302,7 +302,7 @@ Public Class bDayBegin
             CheckDayEndStatus = True
             bBankParameters = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckDayEndStatus", g_modName)
+            Throw LANVOVEXError(ex, "CheckDayEndStatus", g_modName)
         End Try
     End Function
 
@@ -343,7 +343,7 @@ Public Class bDayBegin
                 Call objDB.UpdateBranchesHavingSameDayClearing()
                 SetClearingPresentationDate = True
             Catch ex As Exception
-                Throw VSTLError(ex, "SetClearingPresentationDate", g_modName)
+                Throw LANVOVEXError(ex, "SetClearingPresentationDate", g_modName)
             End Try
         Finally
             ' The table is released whether the update succeeded or threw.
@@ -374,7 +374,7 @@ Public Class bDayBegin
             bBankParameters = Nothing
             GetNextBankWorkingDate = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextBankWorkingDate", g_modName)
+            Throw LANVOVEXError(ex, "GetNextBankWorkingDate", g_modName)
         End Try
     End Function
 
@@ -421,7 +421,7 @@ Public Class bDayBegin
             bBankParameters = Nothing
             UpdateBankWorkingDate = True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateBankWorkingDate", g_modName)
+            Throw LANVOVEXError(ex, "UpdateBankWorkingDate", g_modName)
         End Try
     End Function
 
@@ -438,7 +438,7 @@ Public Class bDayBegin
             bBankParameters = Nothing
             OpenBankSystemLock = True
         Catch ex As Exception
-            Throw VSTLError(ex, "OpenBankSystemLock", g_modName)
+            Throw LANVOVEXError(ex, "OpenBankSystemLock", g_modName)
         End Try
     End Function
 
@@ -472,7 +472,7 @@ Public Class bDayBegin
             objDB = Nothing
             GetNextOpeningDate = dtHoliday
         Catch ex As Exception
-            Throw VSTLError(ex, "OpenBankSystemLock", g_modName)
+            Throw LANVOVEXError(ex, "OpenBankSystemLock", g_modName)
         End Try
 
     End Function
@@ -556,7 +556,7 @@ Public Class bDayBegin
 Nextrec:
             Next
         Catch ex As Exception
-            Throw VSTLError(ex, "OfflinetoOnlineTrn", g_modName)
+            Throw LANVOVEXError(ex, "OfflinetoOnlineTrn", g_modName)
         End Try
     End Function
 
@@ -585,7 +585,7 @@ Nextrec:
             dtinstmentchange = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "geneatealertforInstallmentchange", g_modName)
+            Throw LANVOVEXError(ex, "geneatealertforInstallmentchange", g_modName)
         Finally
 
         End Try
@@ -610,7 +610,7 @@ Nextrec:
                     End If
                 Next
             Catch ex As Exception
-                Throw VSTLError(ex, "InitialiseRunningNumbersFromTables", g_modName)
+                Throw LANVOVEXError(ex, "InitialiseRunningNumbersFromTables", g_modName)
             End Try
         Finally
 

@@ -4,7 +4,7 @@ Imports System.Math
 
 ''' <summary>
 ''' Business object for one day-end step (code, name, indicator), loaded through dDayEndProcessMst.
-''' Every method rethrows errors through VSTLError, tagged with the method name and g_modName.
+''' Every method rethrows errors through LANVOVEXError, tagged with the method name and g_modName.
 ''' </summary>
 Public Class bDayEndProcessMst
     Inherits BusinessCommon
@@ -56,7 +56,7 @@ Public Class bDayEndProcessMst
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
 
     End Sub
@@ -71,7 +71,7 @@ Public Class bDayEndProcessMst
                 .Rows(0).Item("Indicator") = Indicator
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
 
     End Sub
@@ -94,7 +94,7 @@ Public Class bDayEndProcessMst
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
 
     End Function
@@ -108,7 +108,7 @@ Public Class bDayEndProcessMst
             Return ResultRows
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         End Try
 
 
@@ -125,7 +125,7 @@ Public Class bDayEndProcessMst
             Return objData.UpdateIndicator(pCode, pIndicator)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateIndicator", g_modName)
+            Throw LANVOVEXError(ex, "UpdateIndicator", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -143,7 +143,7 @@ Public Class bDayEndProcessMst
             Return ResultRows
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         End Try
 
     End Function
@@ -154,7 +154,7 @@ Public Class bDayEndProcessMst
             objData.UpdateLockerOperationOutTime(dtWorkingDate)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateLockerOperationOutTime", g_modName)
+            Throw LANVOVEXError(ex, "UpdateLockerOperationOutTime", g_modName)
         End Try
 
     End Sub
@@ -165,7 +165,7 @@ Public Class bDayEndProcessMst
             objData.UpdateReceivableProduct(dtWorkingDate)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateReceivableProduct", g_modName)
+            Throw LANVOVEXError(ex, "UpdateReceivableProduct", g_modName)
         End Try
 
     End Sub
@@ -176,7 +176,7 @@ Public Class bDayEndProcessMst
             objData.UpdateProductForReceivableProd(dtWorkingDate)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateProductForReceivableProd", g_modName)
+            Throw LANVOVEXError(ex, "UpdateProductForReceivableProd", g_modName)
         End Try
 
     End Sub

@@ -127,7 +127,7 @@ Public Class bDayEndRptExportPara
             obj = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
 
     End Function
@@ -162,7 +162,7 @@ Public Class bDayEndRptExportPara
             Return objDayEndRptExportPara.InsertUpdateRecord(rsMain)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
 
             objDayEndRptExportPara = Nothing
@@ -180,7 +180,7 @@ Public Class bDayEndRptExportPara
             Dim obj As New dDayEndRptExportPara
             GetList = obj.GetList()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         End Try
     End Function
 

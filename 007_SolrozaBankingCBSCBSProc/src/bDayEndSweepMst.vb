@@ -119,7 +119,7 @@ Partial Public Class bDayEndSweepMst
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
 
         End Try
     End Sub
@@ -146,7 +146,7 @@ Partial Public Class bDayEndSweepMst
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
 
         End Try
 
@@ -165,7 +165,7 @@ Partial Public Class bDayEndSweepMst
             RtnDt = DayEndObj.GetList(pBranchCode)
             Return RtnDt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             RtnDt = Nothing
             DayEndObj = Nothing
@@ -197,7 +197,7 @@ Partial Public Class bDayEndSweepMst
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
 
         Finally
 
@@ -251,7 +251,7 @@ Partial Public Class bDayEndSweepMst
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 
         End Try
     End Function
@@ -263,7 +263,7 @@ Partial Public Class bDayEndSweepMst
             Return DayEndObj.GetAutoNo
 
         Catch ex As Exception
-            Throw VSTLError(ex, "AutoNo", gModuleName)
+            Throw LANVOVEXError(ex, "AutoNo", gModuleName)
 
         Finally
             DayEndObj = Nothing
@@ -304,7 +304,7 @@ Partial Public Class bDayEndSweepMst
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
 
         End Try
     End Sub

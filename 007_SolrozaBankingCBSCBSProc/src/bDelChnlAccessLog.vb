@@ -117,7 +117,7 @@ Public Class bDelChnlAccessLog : Inherits BusinessCommon
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, ProcName, g_modName)
+            Throw LANVOVEXError(ex, ProcName, g_modName)
         End Try
     End Sub
 
@@ -146,7 +146,7 @@ Public Class bDelChnlAccessLog : Inherits BusinessCommon
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, ProcName, g_modName)
+            Throw LANVOVEXError(ex, ProcName, g_modName)
         End Try
     End Sub
 
@@ -172,7 +172,7 @@ Public Class bDelChnlAccessLog : Inherits BusinessCommon
             db = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, ProcName, g_modName)
+            Throw LANVOVEXError(ex, ProcName, g_modName)
         End Try
     End Function
 
@@ -203,7 +203,7 @@ Public Class bDelChnlAccessLog : Inherits BusinessCommon
             InsertUpdateRecord = l_ReturnValue
 
         Catch ex As Exception
-            Throw VSTLError(ex, ProcName, g_modName)
+            Throw LANVOVEXError(ex, ProcName, g_modName)
         End Try
     End Function
 End Class

@@ -103,7 +103,7 @@ Partial Public Class bDelChnlParameters : Inherits BusinessCommon
                 DDIssuAcno = IIf(IsDBNull(.Rows(0)("DDIssuAcno")), 0, .Rows(0)("DDIssuAcno"))
                 ' The value arrives as Object and is narrowed to Short. A stored value outside
                 ' the Short range throws OverflowException, which is rethrown through
-                ' VSTLError.
+                ' LANVOVEXError.
                 DDCrossing = IIf(IsDBNull(.Rows(0)("DDCrossing")), 0, .Rows(0)("DDCrossing"))
                 DDSchdType = IIf(IsDBNull(.Rows(0)("DDSchdType")), "", .Rows(0)("DDSchdType"))
                 DDCommPattern = IIf(IsDBNull(.Rows(0)("DDCommPattern")), 0, .Rows(0)("DDCommPattern"))
@@ -114,7 +114,7 @@ Partial Public Class bDelChnlParameters : Inherits BusinessCommon
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, ProcName, g_modName)
+            Throw LANVOVEXError(ex, ProcName, g_modName)
         End Try
     End Sub
 
@@ -140,7 +140,7 @@ Partial Public Class bDelChnlParameters : Inherits BusinessCommon
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, ProcName, g_modName)
+            Throw LANVOVEXError(ex, ProcName, g_modName)
         End Try
     End Sub
 
@@ -166,7 +166,7 @@ Partial Public Class bDelChnlParameters : Inherits BusinessCommon
             GetRecord = False
 
         Catch ex As Exception
-            Throw VSTLError(ex, ProcName, g_modName)
+            Throw LANVOVEXError(ex, ProcName, g_modName)
         End Try
     End Function
 
@@ -206,7 +206,7 @@ Partial Public Class bDelChnlParameters : Inherits BusinessCommon
             InsertUpdateRecord = l_ReturnValue
 
         Catch ex As Exception
-            Throw VSTLError(ex, ProcName, g_modName)
+            Throw LANVOVEXError(ex, ProcName, g_modName)
         End Try
     End Function
 
@@ -307,7 +307,7 @@ Partial Public Class bDelChnlParameters : Inherits BusinessCommon
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, ProcName, "")
+            Throw LANVOVEXError(ex, ProcName, "")
         End Try
     End Sub
 

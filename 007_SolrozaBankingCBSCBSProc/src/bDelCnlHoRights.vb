@@ -10,7 +10,7 @@ Imports Solroza.Banking.CBS.CBSData
 Public Class bDelCnlHoRights
     Inherits BusinessCommon
     ''' <summary>
-    ''' Passed to VSTLError with the method name so a wrapped exception shows where it came from.
+    ''' Passed to LANVOVEXError with the method name so a wrapped exception shows where it came from.
     ''' </summary>
     Private Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bDelCnlHoRights"
 
@@ -821,7 +821,7 @@ Public Class bDelCnlHoRights
                 ' IIf evaluates both arms, so the column is read twice even when it is NULL. A
                 ' missing column throws before the null test applies. The Object result converts
                 ' to Short at run time; a stored value outside -32768..32767 throws
-                ' OverflowException, which reaches the caller through VSTLError.
+                ' OverflowException, which reaches the caller through LANVOVEXError.
                 TouchScreen = IIf(IsDBNull(.Rows(0).Item("TouchScreen")), 0, .Rows(0).Item("TouchScreen"))
                 CallCentre = IIf(IsDBNull(.Rows(0).Item("CallCentre")), 0, .Rows(0).Item("CallCentre"))
                 eBanking = IIf(IsDBNull(.Rows(0).Item("eBanking")), 0, .Rows(0).Item("eBanking"))
@@ -877,9 +877,9 @@ Public Class bDelCnlHoRights
 
         Catch ex As Exception
 
-            ' Rethrows the exception built by VSTLError, so callers never see the bare exception
+            ' Rethrows the exception built by LANVOVEXError, so callers never see the bare exception
             ' from a bad column or conversion.
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
 
         End Try
 
@@ -887,7 +887,7 @@ Public Class bDelCnlHoRights
 
     ''' <summary>
     ''' Copies every property into the first row of rsMain, column by column. Rows(0) must exist: on
-    ''' an empty table the first line throws IndexOutOfRangeException, wrapped by VSTLError. Call
+    ''' an empty table the first line throws IndexOutOfRangeException, wrapped by LANVOVEXError. Call
     ''' GetRecord successfully before saving.
     ''' </summary>
     Private Sub FillRs()
@@ -949,7 +949,7 @@ Public Class bDelCnlHoRights
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
 
         End Try
 
@@ -986,7 +986,7 @@ Public Class bDelCnlHoRights
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
 
         End Try
 
@@ -1030,7 +1030,7 @@ Public Class bDelCnlHoRights
             Return blnReturn
         Catch ex As Exception
 
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
 
         End Try
 

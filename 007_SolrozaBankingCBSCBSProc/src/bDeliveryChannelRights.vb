@@ -628,7 +628,7 @@ Public Class bDeliveryChannelRights
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
 
     End Sub
@@ -688,7 +688,7 @@ Public Class bDeliveryChannelRights
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
 
     End Sub
@@ -710,7 +710,7 @@ Public Class bDeliveryChannelRights
             dDChnlRights = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
 
     End Function
@@ -738,7 +738,7 @@ Public Class bDeliveryChannelRights
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
 
     End Function
@@ -818,7 +818,7 @@ CleanUp:
             bAcs = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckUser", g_modName)
+            Throw LANVOVEXError(ex, "CheckUser", g_modName)
         End Try
 
     End Function
@@ -1089,7 +1089,7 @@ CleanUp:
             GetLimits = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLimits", g_modName)
+            Throw LANVOVEXError(ex, "GetLimits", g_modName)
         End Try
 
     End Function

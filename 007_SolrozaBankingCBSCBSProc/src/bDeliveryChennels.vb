@@ -5,7 +5,7 @@ Imports Solroza.Banking.CBS.Enums.EnumClass
 
 ''' <summary>
 ''' Business layer for the delivery channels. Most methods create a data or business object,
-''' forward the call and wrap any exception with VSTLError, passing the method name and
+''' forward the call and wrap any exception with LANVOVEXError, passing the method name and
 ''' g_modName. Failures that are not exceptions come back as False or Nothing, with the reason
 ''' in ErrorStr.
 ''' </summary>
@@ -42,7 +42,7 @@ Public Class bDeliveryChennels
             l_bCities = Nothing
 
         Catch excp As Exception
-            Throw VSTLError(excp, "GetCityList", g_modName)
+            Throw LANVOVEXError(excp, "GetCityList", g_modName)
         End Try
     End Function
 
@@ -70,7 +70,7 @@ Public Class bDeliveryChennels
                 GetATMList = Nothing
             End If
         Catch excp As Exception
-            Throw VSTLError(excp, "GetATMList", g_modName)
+            Throw LANVOVEXError(excp, "GetATMList", g_modName)
         End Try
     End Function
 
@@ -89,7 +89,7 @@ Public Class bDeliveryChennels
                 GetPhoneMobileBankNos = Nothing
             End If
         Catch excp As Exception
-            Throw VSTLError(excp, "GetPhoneMobileBankNos", g_modName)
+            Throw LANVOVEXError(excp, "GetPhoneMobileBankNos", g_modName)
         End Try
     End Function
 
@@ -107,7 +107,7 @@ Public Class bDeliveryChennels
                 GetSecuritywiseMargins = Nothing
             End If
         Catch excp As Exception
-            Throw VSTLError(excp, "GetSecuritywiseMargins", g_modName)
+            Throw LANVOVEXError(excp, "GetSecuritywiseMargins", g_modName)
         End Try
     End Function
 
@@ -126,7 +126,7 @@ Public Class bDeliveryChennels
                 GetLoanPurposeList = Nothing
             End If
         Catch excp As Exception
-            Throw VSTLError(excp, "GetLoanPurposeList", g_modName)
+            Throw LANVOVEXError(excp, "GetLoanPurposeList", g_modName)
         End Try
     End Function
 
@@ -149,7 +149,7 @@ Public Class bDeliveryChennels
                 GetForexRates = Nothing
             End If
         Catch excp As Exception
-            Throw VSTLError(excp, "GetForexRates", g_modName)
+            Throw LANVOVEXError(excp, "GetForexRates", g_modName)
         End Try
     End Function
 
@@ -183,7 +183,7 @@ Public Class bDeliveryChennels
             l_rsQueue = Nothing
             l_dAcc = Nothing
         Catch excp As Exception
-            Throw VSTLError(excp, "GetGroupAccounts", g_modName)
+            Throw LANVOVEXError(excp, "GetGroupAccounts", g_modName)
         End Try
     End Function
 
@@ -213,7 +213,7 @@ Public Class bDeliveryChennels
             l_rsQueue = Nothing
             l_dAcc = Nothing
         Catch excp As Exception
-            Throw VSTLError(excp, "GetGroupAccountsForMobileBank", g_modName)
+            Throw LANVOVEXError(excp, "GetGroupAccountsForMobileBank", g_modName)
         End Try
     End Function
 
@@ -226,7 +226,7 @@ Public Class bDeliveryChennels
 
             Return Nothing
         Catch excp As Exception
-            Throw VSTLError(excp, "GetGovtUtilAcList", g_modName)
+            Throw LANVOVEXError(excp, "GetGovtUtilAcList", g_modName)
         End Try
     End Function
 
@@ -336,7 +336,7 @@ ExitProc:
             l_bAccounts = Nothing
             l_bDepositMaster = Nothing
         Catch excp As Exception
-            Throw VSTLError(excp, "GetBalance", g_modName)
+            Throw LANVOVEXError(excp, "GetBalance", g_modName)
         End Try
     End Function
 
@@ -405,7 +405,7 @@ ExitProc:
             l_bAccounts = Nothing
             l_bBranchMaster = Nothing
         Catch excp As Exception
-            Throw VSTLError(excp, "GetGroupBalance", g_modName)
+            Throw LANVOVEXError(excp, "GetGroupBalance", g_modName)
         End Try
     End Function
 
@@ -422,7 +422,7 @@ ExitProc:
             GetLastFiveTrn = l_dDeliveryChannels.GetLastFiveTrn(pChannelID, CLng(pAcno), NumberOfTransactions, bytCRDR, pLastMonths)
             l_dDeliveryChannels = Nothing
         Catch excp As Exception
-            Throw VSTLError(excp, "GetLastFiveTrn", g_modName)
+            Throw LANVOVEXError(excp, "GetLastFiveTrn", g_modName)
         End Try
     End Function
 
@@ -537,7 +537,7 @@ ExitProc:
             l_bDeliveryChannelRights = Nothing
             GetPartyStatement = Nothing
         Catch excp As Exception
-            Throw VSTLError(excp, "GetPartyStatement", g_modName)
+            Throw LANVOVEXError(excp, "GetPartyStatement", g_modName)
         End Try
     End Function
 
@@ -551,7 +551,7 @@ ExitProc:
 
             l_dDeliveryChannels = Nothing
         Catch excp As Exception
-            Throw VSTLError(excp, "GetChequeStatus", g_modName)
+            Throw LANVOVEXError(excp, "GetChequeStatus", g_modName)
         End Try
     End Function
 
@@ -602,7 +602,7 @@ ExitProc:
             l_dDeliveryChannels = Nothing
             l_bDeliveryChannelRights = Nothing
         Catch excp As Exception
-            Throw VSTLError(excp, "StopPayCheque", g_modName)
+            Throw LANVOVEXError(excp, "StopPayCheque", g_modName)
         End Try
     End Function
 
@@ -714,7 +714,7 @@ exitproc:
             l_oboocc = Nothing
             lBills = Nothing
         Catch excp As Exception
-            Throw VSTLError(excp, "GetBillsStatus", g_modName)
+            Throw LANVOVEXError(excp, "GetBillsStatus", g_modName)
         End Try
     End Function
 
@@ -727,7 +727,7 @@ exitproc:
 
             l_dBLimit = Nothing
         Catch excp As Exception
-            Throw VSTLError(excp, "GetBillsLimitList", g_modName)
+            Throw LANVOVEXError(excp, "GetBillsLimitList", g_modName)
         End Try
     End Function
 
@@ -749,7 +749,7 @@ exitproc:
             End With
             GetLastDepDetails = rsDep.Rows.Count <> 0
         Catch excp As Exception
-            Throw VSTLError(excp, "GetLastDepDetails", g_modName)
+            Throw LANVOVEXError(excp, "GetLastDepDetails", g_modName)
         End Try
     End Function
 
@@ -790,7 +790,7 @@ exitproc:
 ExitProc:
             l_bAccounts = Nothing
         Catch excp As Exception
-            Throw VSTLError(excp, "GetRDAcDetails", g_modName)
+            Throw LANVOVEXError(excp, "GetRDAcDetails", g_modName)
         End Try
     End Function
 
@@ -871,7 +871,7 @@ ExitProc:
             lDepositMaster = Nothing
             l_bDeliveryChannelRights = Nothing
         Catch excp As Exception
-            Throw VSTLError(excp, "IntPaymentAllowed", g_modName)
+            Throw LANVOVEXError(excp, "IntPaymentAllowed", g_modName)
         End Try
     End Function
 
@@ -914,7 +914,7 @@ ExitProc:
 ExitProc:
             l_dDeliveryChannels = Nothing
         Catch excp As Exception
-            Throw VSTLError(excp, "SIQuery", g_modName)
+            Throw LANVOVEXError(excp, "SIQuery", g_modName)
         End Try
     End Function
 
@@ -937,7 +937,7 @@ ExitProc:
             l_bDelChnlParameters = Nothing
             l_bCommission = Nothing
         Catch excp As Exception
-            Throw VSTLError(excp, "GetDDCommission", g_modName)
+            Throw LANVOVEXError(excp, "GetDDCommission", g_modName)
         End Try
     End Function
 
@@ -954,7 +954,7 @@ ExitProc:
             GetDepAccounts = True
 ExitProc:
         Catch excp As Exception
-            Throw VSTLError(excp, "GetDepAccounts", g_modName)
+            Throw LANVOVEXError(excp, "GetDepAccounts", g_modName)
         End Try
     End Function
 
@@ -967,7 +967,7 @@ ExitProc:
 
             l_bLocker = Nothing
         Catch excp As Exception
-            Throw VSTLError(excp, "GetLockerTypes", g_modName)
+            Throw LANVOVEXError(excp, "GetLockerTypes", g_modName)
         End Try
     End Function
 
@@ -980,7 +980,7 @@ ExitProc:
             GetChequeStatusByCustID = l_dDeliveryChannels.GetChequeStatusByCustID(pChannelID, pCustNo, pChqNo)
             l_dDeliveryChannels = Nothing
         Catch excp As Exception
-            Throw VSTLError(excp, "GetChequeStatusByCustID", g_modName)
+            Throw LANVOVEXError(excp, "GetChequeStatusByCustID", g_modName)
         End Try
     End Function
 
@@ -996,7 +996,7 @@ ExitProc:
 
             l_dDeliveryChannels = Nothing
         Catch excp As Exception
-            Throw VSTLError(excp, "GetLastFiveTrnForATM", g_modName)
+            Throw LANVOVEXError(excp, "GetLastFiveTrnForATM", g_modName)
         End Try
     End Function
 
@@ -1071,7 +1071,7 @@ exitproc:
             l_dDeliveryChannels = Nothing
             GetPartyStatementByDate = Nothing
         Catch excp As Exception
-            Throw VSTLError(excp, "GetPartyStatementByDate ", g_modName)
+            Throw LANVOVEXError(excp, "GetPartyStatementByDate ", g_modName)
         End Try
     End Function
 
@@ -1147,7 +1147,7 @@ exitproc:
             l_dDeliveryChannels = Nothing
             GetPartyStatementByDateNew = Nothing
         Catch excp As Exception
-            Throw VSTLError(excp, "GetPartyStatementByDate ", g_modName)
+            Throw LANVOVEXError(excp, "GetPartyStatementByDate ", g_modName)
         End Try
     End Function
 End Class

@@ -102,7 +102,7 @@ End Property
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
     ''' <summary>
@@ -122,7 +122,7 @@ End Property
             End With
         Catch ex As Exception
 
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 	''' <summary>
@@ -145,7 +145,7 @@ vdbSCB = New dDenoParameters
 
     Catch ex As Exception
 
-        Throw VSTLError(ex, "GetRecord", g_modName)
+        Throw LANVOVEXError(ex, "GetRecord", g_modName)
     End Try
 End Function
 	Public Function InsertUpdateRecord(ByRef UpdateMode As DataUpdateEnum) As Boolean
@@ -173,7 +173,7 @@ End Function
             vdbAcStatus = Nothing
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
         End Try
 	End Function
@@ -184,7 +184,7 @@ Public Function GetListByCurrencyCode(ByVal pCurrencyCode As String) As DataTabl
         Return dbCountry.GetListByCurrencyCode(pCurrencyCode)
     Catch ex As Exception
 
-        Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+        Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
     Finally
         dbCountry = Nothing
     End Try

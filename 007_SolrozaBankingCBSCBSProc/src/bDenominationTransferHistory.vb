@@ -6,7 +6,7 @@
 Public Class bDenominationTransferHistory
     Inherits BusinessCommon
     ''' <summary>
-    ''' Passed to VSTLError so that wrapped errors name this class.
+    ''' Passed to LANVOVEXError so that wrapped errors name this class.
     ''' </summary>
     Private Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bDenominationTransferHistory"
 
@@ -575,9 +575,9 @@ Public Class bDenominationTransferHistory
             End If
 
         Catch ex As Exception
-            ' Any failure, including the data layer's, is rethrown wrapped by VSTLError with the
+            ' Any failure, including the data layer's, is rethrown wrapped by LANVOVEXError with the
             ' method name and g_modName. No partial result is returned.
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -627,7 +627,7 @@ Public Class bDenominationTransferHistory
         Catch ex As Exception
             ' A failure here can leave rsMain holding the row as filled by FillRs, with the
             ' properties not yet refreshed from it.
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 

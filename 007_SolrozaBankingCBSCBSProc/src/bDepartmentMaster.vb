@@ -99,7 +99,7 @@ Public Class bDepartmentMaster
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             vdbDept = Nothing
         End Try
@@ -124,7 +124,7 @@ Public Class bDepartmentMaster
             InsertUpdateRecord = vdbDept.InsertUpdateRecord(rsMain)
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             vdbDept = Nothing
         End Try
@@ -139,7 +139,7 @@ Public Class bDepartmentMaster
             vdbDept = New dDepartmentMaster
             Return vdbDept.GetList(pOrgCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             vdbDept = Nothing
         End Try

@@ -227,9 +227,9 @@ Partial Public Class bDepositBooking
 
         Catch ex As Exception
             ' Any failure above, including a missing row or column or a failed conversion, is
-            ' rethrown as the exception VSTLError builds from the original, tagged with this
+            ' rethrown as the exception LANVOVEXError builds from the original, tagged with this
             ' routine's name and g_modName.
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 

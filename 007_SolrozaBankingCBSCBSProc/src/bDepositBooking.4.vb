@@ -248,8 +248,8 @@ Partial Public Class bDepositBooking
         Catch ex As Exception
             ' Each assignment takes effect as soon as it runs, so a failure part way through
             ' leaves the earlier columns already changed. The error is passed on through
-            ' VSTLError with the routine name.
-            Throw basGen.VSTLError(ex, "FillRs", g_modName)
+            ' LANVOVEXError with the routine name.
+            Throw basGen.LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 #End Region

@@ -330,7 +330,7 @@ Partial Public Class bDepositBooking
         Catch ex As Exception
             ' Any exception ends the whole run, and instruction groups already processed are not
             ' revisited here.
-            Throw VSTLError(ex, msubName, g_modName)
+            Throw LANVOVEXError(ex, msubName, g_modName)
         End Try
     End Function
 
@@ -350,7 +350,7 @@ Partial Public Class bDepositBooking
                 FillLoanInfo(pobjAccounts, pAmount)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "FillLoanInfoCommon", g_modName)
+            Throw LANVOVEXError(ex, "FillLoanInfoCommon", g_modName)
         End Try
 
     End Sub
@@ -468,7 +468,7 @@ Partial Public Class bDepositBooking
             mLoanDetails = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, msubName, g_modName)
+            Throw LANVOVEXError(ex, msubName, g_modName)
         End Try
     End Sub
 

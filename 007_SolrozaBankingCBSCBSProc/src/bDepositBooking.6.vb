@@ -40,7 +40,7 @@ Partial Public Class bDepositBooking
             vsPrincipal3 = decRecPrinciple
         Catch ex As Exception
             ' Wraps any failure with this method's name before rethrowing.
-            Throw VSTLError(ex, "ShowExtraLoanDtl", g_modName)
+            Throw LANVOVEXError(ex, "ShowExtraLoanDtl", g_modName)
         End Try
     End Sub
 
@@ -245,7 +245,7 @@ Partial Public Class bDepositBooking
             decRecPrincipal = decVoucherAmt
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillLoanRepaymentForBRISAREL", g_modName)
+            Throw LANVOVEXError(ex, "FillLoanRepaymentForBRISAREL", g_modName)
         Finally
 
         End Try

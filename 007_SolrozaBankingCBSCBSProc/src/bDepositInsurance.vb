@@ -249,7 +249,7 @@ Public Class bDepositInsurance
             CustSecLineNo = CInt(IIf(IsDBNull(rsMain.Rows(0).Item("CustSecLineNo")), 0, rsMain.Rows(0).Item("CustSecLineNo")))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
     ''' <summary>
@@ -284,7 +284,7 @@ Public Class bDepositInsurance
             dr.Item("CustNo") = mvarCustNo
             dr.Item("CustSecLineNo") = CustSecLineNo
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -322,7 +322,7 @@ Public Class bDepositInsurance
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             rsInsuranceMaster = Nothing
         End Try
@@ -363,7 +363,7 @@ Public Class bDepositInsurance
                 ' In update mode the row is loaded again from the data layer instead of reusing
                 ' rsMain. The customer path here passes SecurityCode where the account path passes
                 ' LimitNumber. If nothing is found, FillRs fails on Rows(0) and the error is
-                ' rethrown through VSTLError.
+                ' rethrown through LANVOVEXError.
                 If IsNothing(blnCstSecurityLine) Then
                     rsMain = rsInsuranceMaster.GetRecord(Acno, LimitNumber, SecuritySrNo, IsDummy, Nothing, Nothing, Nothing, IsforDeposit)
 
@@ -379,7 +379,7 @@ Public Class bDepositInsurance
             Return rsInsuranceMaster.InsertUpdateRecord(rsMain)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             rsInsuranceMaster = Nothing
         End Try
@@ -398,7 +398,7 @@ Public Class bDepositInsurance
             ' reverse of this method's parameter order.
             Return rsInsuranceMaster.Pass(AuthoId, iBranchId, Acno, lgCstSecLineNo, iLmtNo, iSpr, Nothing)
         Catch ex As Exception
-            Throw VSTLError(ex, "Pass", g_modName)
+            Throw LANVOVEXError(ex, "Pass", g_modName)
         Finally
             rsInsuranceMaster = Nothing
         End Try
@@ -419,7 +419,7 @@ Public Class bDepositInsurance
             Return rsInsuranceMaster.Reject(AuthoId, iBranchId, Acno, iLmtNo, iSpr, Nothing)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Pass", g_modName)
+            Throw LANVOVEXError(ex, "Pass", g_modName)
         Finally
             rsInsuranceMaster = Nothing
         End Try

@@ -164,7 +164,7 @@ Partial Public Class bDepositMaster
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "GetExcessInterestValues", g_modName)
+            Throw LANVOVEXError(ex, "GetExcessInterestValues", g_modName)
         Finally
             mAccountType = Nothing
         End Try
@@ -194,7 +194,7 @@ Partial Public Class bDepositMaster
                 AddFDInPrintQ = .InsertUpdateRecord(DataUpdateEnum.InsertUpdate)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "AddFDInPrintQ", g_modName)
+            Throw LANVOVEXError(ex, "AddFDInPrintQ", g_modName)
         Finally
             mFDReprint = Nothing
         End Try
@@ -335,7 +335,7 @@ ContinueValues:
 ContinueMatValues:
             Next mArrCount
         Catch ex As Exception
-            Throw VSTLError(ex, "DistributeIntMat", g_modName)
+            Throw LANVOVEXError(ex, "DistributeIntMat", g_modName)
         End Try
 
 ErrHand:
@@ -352,7 +352,7 @@ ErrHand:
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CopyDistributionDetails", g_modName)
+            Throw LANVOVEXError(ex, "CopyDistributionDetails", g_modName)
         Finally
 
         End Try
@@ -421,7 +421,7 @@ ErrHand:
                     End If
                 End With
             Catch ex As Exception
-                Throw VSTLError(ex, "IsValidForNewDailyDeposit", g_modName)
+                Throw LANVOVEXError(ex, "IsValidForNewDailyDeposit", g_modName)
             Finally
             End Try
         End With
@@ -459,7 +459,7 @@ ErrHand:
                 MarkRDInstallmentReversal = Me.InsertUpdateRecord(DataUpdateEnum.UpdateOnly)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkRDInstallmentReversal", g_modName)
+            Throw LANVOVEXError(ex, "MarkRDInstallmentReversal", g_modName)
         Finally
             rsDt = Nothing
         End Try

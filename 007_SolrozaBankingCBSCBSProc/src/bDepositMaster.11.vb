@@ -145,7 +145,7 @@ Partial Public Class bDepositMaster
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkRDInstallmentReversal", g_modName)
+            Throw LANVOVEXError(ex, "MarkRDInstallmentReversal", g_modName)
         End Try
     End Sub
     ''' <summary>
@@ -231,7 +231,7 @@ Partial Public Class bDepositMaster
             mvarOldDepositNumber = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InitialiseValuesForRenewal", g_modName)
+            Throw LANVOVEXError(ex, "InitialiseValuesForRenewal", g_modName)
         End Try
     End Sub
 
@@ -288,7 +288,7 @@ CheckFDRPrinted:
             End If
 cleanup:
         Catch ex As Exception
-            Throw VSTLError(ex, "InitialiseValuesForRenewal", g_modName)
+            Throw LANVOVEXError(ex, "InitialiseValuesForRenewal", g_modName)
         Finally
             objAccountType = Nothing
         End Try
@@ -351,7 +351,7 @@ cleanup:
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GiveRatePatternChangeEffect", g_modName)
+            Throw LANVOVEXError(ex, "GiveRatePatternChangeEffect", g_modName)
         Finally
             ds = Nothing
             objDeposit = Nothing
@@ -523,7 +523,7 @@ EIX:
             Return lintValue
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GiveRatePatternChangeEffect", g_modName)
+            Throw LANVOVEXError(ex, "GiveRatePatternChangeEffect", g_modName)
         Finally
             objFDInterest = Nothing
             objDailyDeposit = Nothing
@@ -621,7 +621,7 @@ EIX:
 
             End Select
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRDPenalCharges", g_modName)
+            Throw LANVOVEXError(ex, "GetRDPenalCharges", g_modName)
         Finally
             objChrCalc = Nothing
             objBrGredephr = Nothing
@@ -649,7 +649,7 @@ EIX:
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcTypeNoOfDays", g_modName)
+            Throw LANVOVEXError(ex, "GetAcTypeNoOfDays", g_modName)
         Finally
             objAcType = Nothing
         End Try

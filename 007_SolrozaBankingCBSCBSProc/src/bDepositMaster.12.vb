@@ -21,7 +21,7 @@ Partial Public Class bDepositMaster
                 Return .GetRatePatternDescr(pPatternCode)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRatePatternDescr", g_modName)
+            Throw LANVOVEXError(ex, "GetRatePatternDescr", g_modName)
         Finally
             objDepositMaster = Nothing
         End Try
@@ -49,7 +49,7 @@ Partial Public Class bDepositMaster
                 IsValidforDepPayment = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidforDepPayment", g_modName)
+            Throw LANVOVEXError(ex, "IsValidforDepPayment", g_modName)
         Finally
             objTrnFixedDeposit = Nothing
             dt = Nothing
@@ -231,7 +231,7 @@ Partial Public Class bDepositMaster
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CalculatePartWithInterest", g_modName)
+            Throw LANVOVEXError(ex, "CalculatePartWithInterest", g_modName)
         End Try
 
     End Sub
@@ -239,7 +239,7 @@ Partial Public Class bDepositMaster
         Try
             Return New dDepositmaster().GetTotalForDepositAcNo(DepositAcNo, pCustomerNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTotalForDepositAcNo", g_modName)
+            Throw LANVOVEXError(ex, "GetTotalForDepositAcNo", g_modName)
         End Try
     End Function
     Public Function GetTotalDepositAmountForCustomer(pCustNo As Integer) As Decimal
@@ -258,7 +258,7 @@ Partial Public Class bDepositMaster
             End If
             Return mDepAmount + mIntAmount
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTotalForDepositAcNo", g_modName)
+            Throw LANVOVEXError(ex, "GetTotalForDepositAcNo", g_modName)
         End Try
     End Function
     Public Function GetSIDebitAcNo(ByVal AcNo As Long, ByVal DepositNo As Integer) As Long
@@ -266,7 +266,7 @@ Partial Public Class bDepositMaster
         Try
             mDebitAcNo = New dDepositmaster().GetSIDebitAcNo(AcNo, DepositNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSIDebitAcNo", g_modName)
+            Throw LANVOVEXError(ex, "GetSIDebitAcNo", g_modName)
         End Try
         Return mDebitAcNo
     End Function
@@ -274,7 +274,7 @@ Partial Public Class bDepositMaster
         Try
             Return New dDepositmaster().GetDataForInterestDisplay(pAcNo, pDepositNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDataForInterestDisplay", g_modName)
+            Throw LANVOVEXError(ex, "GetDataForInterestDisplay", g_modName)
         End Try
     End Function
 
@@ -309,7 +309,7 @@ Partial Public Class bDepositMaster
             End If
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForIntCalc", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordForIntCalc", g_modName)
         Finally
             objDeposit = Nothing
             objAccounts = Nothing
@@ -322,7 +322,7 @@ Partial Public Class bDepositMaster
             objDepositMaster = New dDepositmaster
             DenominationNotEntered = objDepositMaster.DenominationNotEntered(pAcNo, pDepNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "DenominationNotEntered", g_modName)
+            Throw LANVOVEXError(ex, "DenominationNotEntered", g_modName)
         End Try
 
     End Function
@@ -333,7 +333,7 @@ Partial Public Class bDepositMaster
             objDepositMaster = New dDepositmaster
             GetDepositListForFDODRateChange = objDepositMaster.GetDepositListForFDODRateChange(mWorkingDate, mDoNotCheckMaturityDate, mAcno, mDepno)
         Catch ex As Exception
-            Throw VSTLError(ex, "DenominationNotEntered", g_modName)
+            Throw LANVOVEXError(ex, "DenominationNotEntered", g_modName)
         End Try
 
     End Function
@@ -408,7 +408,7 @@ Partial Public Class bDepositMaster
                             CType(IIf(IsDBNull(InterestReference) Or InterestReference = 0, False, True), Boolean), , False, True)
             Return mIDInterest
         Catch ex As Exception
-            Throw VSTLError(ex, "GetHolidayInterest", g_modName)
+            Throw LANVOVEXError(ex, "GetHolidayInterest", g_modName)
         End Try
     End Function
 
@@ -442,7 +442,7 @@ Partial Public Class bDepositMaster
             End If
             Return ""
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFDReceiptNumber", g_modName)
+            Throw LANVOVEXError(ex, "GetFDReceiptNumber", g_modName)
         End Try
     End Function
 
@@ -528,7 +528,7 @@ Partial Public Class bDepositMaster
             mTotalInterest = AmountRoundOff(mTotalInterest, CSng(objAccountType.CreditInterestRoundOff), False)
             Return mTotalInterest
         Catch ex As Exception
-            Throw VSTLError(ex, "CalcRDDepInt", g_modName)
+            Throw LANVOVEXError(ex, "CalcRDDepInt", g_modName)
         End Try
     End Function
 
@@ -560,7 +560,7 @@ Partial Public Class bDepositMaster
             GetMinBalBetweenDate = mMinBalance
             objBalances = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMinBalBetweenDate", g_modName)
+            Throw LANVOVEXError(ex, "GetMinBalBetweenDate", g_modName)
         End Try
     End Function
 

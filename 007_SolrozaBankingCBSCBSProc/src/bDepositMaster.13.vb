@@ -17,7 +17,7 @@ Partial Public Class bDepositMaster
             Dim recDepositmaster As New dDepositmaster
             DepositqueryDetailsForEVBEFEN = recDepositmaster.DepositqueryDetailsForEVBEFEN(pAcno)
         Catch ex As Exception
-            Throw VSTLError(ex, "DepositqueryDetailsForEVBEFEN", g_modName)
+            Throw LANVOVEXError(ex, "DepositqueryDetailsForEVBEFEN", g_modName)
         End Try
     End Function
 
@@ -107,7 +107,7 @@ Partial Public Class bDepositMaster
             decTotTempIntAmt = AmountRoundOff(decTotTempIntAmt, 1)
             Return decTotTempIntAmt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNewPrematureInt", g_modName)
+            Throw LANVOVEXError(ex, "GetNewPrematureInt", g_modName)
         End Try
     End Function
 
@@ -187,7 +187,7 @@ Partial Public Class bDepositMaster
             Return pTempDate
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetProvisionDueDate", g_modName)
+            Throw LANVOVEXError(ex, "GetProvisionDueDate", g_modName)
         End Try
     End Function
 
@@ -360,7 +360,7 @@ LoopForward:
             CalcRDDepIntForPreMature = dblPrematureInterest
             mvarPreMatureInterest = dblPrematureInterest
         Catch ex As Exception
-            Throw VSTLError(ex, "CalcRDDepIntForPreMature", g_modName)
+            Throw LANVOVEXError(ex, "CalcRDDepIntForPreMature", g_modName)
         Finally
             If Not (recAccountTypeBr Is Nothing) Then
                 recAccountTypeBr.Dispose()
@@ -437,7 +437,7 @@ LoopForward:
             ' Also returns True when no deposit record is found.
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "RevertFiscalForPartWithdrawalInt", g_modName)
+            Throw LANVOVEXError(ex, "RevertFiscalForPartWithdrawalInt", g_modName)
         Finally
             objDepositmaster = Nothing
         End Try
@@ -547,7 +547,7 @@ LoopForward:
             dRepPayInterestSchedule.InsertUpdateRecord(dtSchedule)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GenereRepaymentScheduleforNonCummFD", g_modName)
+            Throw LANVOVEXError(ex, "GenereRepaymentScheduleforNonCummFD", g_modName)
         Finally
             dRepPayInterestSchedule = Nothing
             objAccountTypeBr = Nothing
@@ -573,7 +573,7 @@ LoopForward:
 
             Return blnIsProvDate
         Catch ex As Exception
-            Throw VSTLError(ex, "IsProvDateAsPerPartyQuarter", g_modName)
+            Throw LANVOVEXError(ex, "IsProvDateAsPerPartyQuarter", g_modName)
         Finally
             objAccountTybr = Nothing
         End Try
@@ -585,7 +585,7 @@ LoopForward:
             objPPSBData = New dDepositmaster
             GetListForInterest = objPPSBData.GetListForInterest(CType(iAcno, Long), dtToDate, pIsForTDSProjection)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForInterest", g_modName)
+            Throw LANVOVEXError(ex, "GetListForInterest", g_modName)
         Finally
             objPPSBData = Nothing
         End Try

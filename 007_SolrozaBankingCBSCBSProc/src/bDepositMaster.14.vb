@@ -19,7 +19,7 @@ Partial Public Class bDepositMaster
         Catch ex As Exception
             ' The method name and g_modName go into the standard error so a failure can be traced
             ' back to this class and call.
-            Throw VSTLError(ex, "GetListForDepositDetailForFlexi", g_modName)
+            Throw LANVOVEXError(ex, "GetListForDepositDetailForFlexi", g_modName)
         End Try
     End Function
 #End Region
@@ -38,7 +38,7 @@ Partial Public Class bDepositMaster
             ' catch below wraps that like any other failure.
             GetCorrectionBatchID = CInt(objrunningnumber.NextNumber(RunningNumbersEnum.CorrectionBathchID))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCorrectionBatchID", g_modName)
+            Throw LANVOVEXError(ex, "GetCorrectionBatchID", g_modName)
         End Try
     End Function
 

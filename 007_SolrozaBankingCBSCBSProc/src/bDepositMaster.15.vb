@@ -1067,7 +1067,7 @@ Partial Public Class bDepositMaster : Inherits BusinessCommon : Implements IDisp
             ' Every failure, including an empty rsMain or an overflowing conversion, is
             ' rethrown wrapped with this procedure's name and module name. No error is
             ' swallowed here.
-            Throw VSTLError(ex, strProc, g_modName)
+            Throw LANVOVEXError(ex, strProc, g_modName)
         Finally
             ' Runs on both success and failure, so the reference to cHistory is always dropped
             ' when the method leaves.

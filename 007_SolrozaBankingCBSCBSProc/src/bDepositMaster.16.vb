@@ -47,7 +47,7 @@ Partial Public Class bDepositMaster
             Next
             ReverseDailyDepositCorrDetails = True
         Catch ex As Exception
-            Throw VSTLError(ex, "ReverseDailyDepositCorrDetails", g_modName)
+            Throw LANVOVEXError(ex, "ReverseDailyDepositCorrDetails", g_modName)
 
         End Try
 
@@ -133,7 +133,7 @@ Partial Public Class bDepositMaster
             Next
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GenereateInterestPaymentScheduleforFDNonCumm", g_modName)
+            Throw LANVOVEXError(ex, "GenereateInterestPaymentScheduleforFDNonCumm", g_modName)
         End Try
     End Sub
 
@@ -191,7 +191,7 @@ Partial Public Class bDepositMaster
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAgentCommForRev", g_modName)
+            Throw LANVOVEXError(ex, "GetAgentCommForRev", g_modName)
         Finally
             objbDailyAgent = Nothing
             objdDailyDepositTransaction = Nothing
@@ -388,7 +388,7 @@ Partial Public Class bDepositMaster
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidForPaymentForSecurity", g_modName)
+            Throw LANVOVEXError(ex, "IsValidForPaymentForSecurity", g_modName)
         Finally
             objbLien = Nothing
             objdDailyTransaction = Nothing
@@ -412,7 +412,7 @@ Partial Public Class bDepositMaster
             Return objdDepMaster.UpdateDepMasterForIntCalc(pAcno, pDepNo, InterestAmount, ProvisionDate, AccumulateInterest, InterestPaid, InterestPaidDate, FiscalAmount, TaxAmount, CummulativeTax, YearlyTax, TDSReceived, TDSRecoverable, TdsMaturity, ProvisionDueDate, EnticipatedInterest)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateDepMasterForIntCalc", g_modName)
+            Throw LANVOVEXError(ex, "UpdateDepMasterForIntCalc", g_modName)
         Finally
             objdDepMaster = Nothing
         End Try

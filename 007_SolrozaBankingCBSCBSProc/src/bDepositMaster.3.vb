@@ -186,9 +186,9 @@ Partial Public Class bDepositMaster
                 End If
             End If
         Catch ex As Exception
-            ' Every failure, including an empty table or a missing column, goes to VSTLError along
-            ' with the method name and g_modName. Whatever VSTLError returns is what gets thrown.
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            ' Every failure, including an empty table or a missing column, goes to LANVOVEXError along
+            ' with the method name and g_modName. Whatever LANVOVEXError returns is what gets thrown.
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
 
     End Sub

@@ -196,7 +196,7 @@ Partial Public Class bDepositMaster
 
         Catch ex As Exception
             ' The error is rethrown with the method and module names added.
-            Throw VSTLError(ex, "FillOtherProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillOtherProperties", g_modName)
         Finally
 
         End Try

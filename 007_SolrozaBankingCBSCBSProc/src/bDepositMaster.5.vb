@@ -182,7 +182,7 @@ Partial Public Class bDepositMaster
                ' Any failure, including an empty table or an unknown column name, is wrapped with
                ' this method name and rethrown. Columns assigned before the failing line keep
                ' their new values.
-               Throw VSTLError(ex, "FillRs", g_modName)
+               Throw LANVOVEXError(ex, "FillRs", g_modName)
            End Try
        End Sub
 

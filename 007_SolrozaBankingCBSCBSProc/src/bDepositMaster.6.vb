@@ -566,7 +566,7 @@ SKIP_MATURED_DEBIT:
         Catch ex As Exception
             ' Any failure is rethrown wrapped with this method's name, so no partial amounts
             ' are trusted by callers.
-            Throw VSTLError(ex, "CalculateValuesForTransaction", g_modName)
+            Throw LANVOVEXError(ex, "CalculateValuesForTransaction", g_modName)
         End Try
     End Sub
 End Class

@@ -381,8 +381,8 @@ Partial Public Class bDepositMaster
 
         Catch Ex As Exception
             ' Every failure, including in the lookup or the calculation, is rethrown through
-            ' VSTLError tagged with the method name and g_modName.
-            Throw VSTLError(Ex, "VoucherList", g_modName)
+            ' LANVOVEXError tagged with the method name and g_modName.
+            Throw LANVOVEXError(Ex, "VoucherList", g_modName)
         End Try
     End Function
 

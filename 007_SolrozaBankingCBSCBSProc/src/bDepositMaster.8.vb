@@ -43,7 +43,7 @@ Partial Public Class bDepositMaster
             mvarAcStatusDesc = gStatisticsDescr(spStatictics.ACC_STATUS, mvarStatus)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRelatedDescrProp", g_modName)
+            Throw LANVOVEXError(ex, "FillRelatedDescrProp", g_modName)
 
         End Try
     End Function
@@ -64,7 +64,7 @@ Partial Public Class bDepositMaster
                 Return Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByCustNo", g_modName)
+            Throw LANVOVEXError(ex, "GetListByCustNo", g_modName)
         Finally
             ' The return value is already taken before Finally runs, so clearing oDataTab here
             ' does not affect what the caller receives.
@@ -82,7 +82,7 @@ Partial Public Class bDepositMaster
             GetDepositRenewableList = oBusObj.GetDepositRenewableList(Acno)
             oBusObj = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDepositRenewableList", g_modName)
+            Throw LANVOVEXError(ex, "GetDepositRenewableList", g_modName)
         End Try
     End Function
     Public Function isValidForFdRenRequest(ByVal dblAcNo As Double, ByVal intDepNo As Short, ByRef strRtnName As String) As Boolean
@@ -135,7 +135,7 @@ Partial Public Class bDepositMaster
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "isValidForFdRenRequest", g_modName)
+            Throw LANVOVEXError(ex, "isValidForFdRenRequest", g_modName)
         Finally
             oBusAc = Nothing
         End Try
@@ -248,7 +248,7 @@ Partial Public Class bDepositMaster
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsExtValid", g_modName)
+            Throw LANVOVEXError(ex, "IsExtValid", g_modName)
         Finally
         End Try
     End Function
@@ -344,7 +344,7 @@ Partial Public Class bDepositMaster
                 mvarErrorStr = mvarErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0558")
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsConvValid", g_modName)
+            Throw LANVOVEXError(ex, "IsConvValid", g_modName)
         Finally
             oAccount = Nothing
             oLien = Nothing
@@ -412,7 +412,7 @@ lblContinue:
                 mvarErrorStr = mvarErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0564")
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidDueDateChange", g_modName)
+            Throw LANVOVEXError(ex, "IsValidDueDateChange", g_modName)
         Finally
             oAccount = Nothing
         End Try
@@ -453,7 +453,7 @@ lblContinue:
             oAccount = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidAcNoCorrection", g_modName)
+            Throw LANVOVEXError(ex, "IsValidAcNoCorrection", g_modName)
 
         End Try
     End Function
@@ -478,7 +478,7 @@ lblContinue:
             Return oDataTab
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForConversionFrom", g_modName)
+            Throw LANVOVEXError(ex, "GetListForConversionFrom", g_modName)
         End Try
     End Function
     Public Function GetListForConversionTo(ByVal plngCustId As Integer, ByVal pdblAcNo As Double, ByVal pIntDepositNo As Short) As DataTable
@@ -501,7 +501,7 @@ lblContinue:
 
             Return oDataTab
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForConversionTo", g_modName)
+            Throw LANVOVEXError(ex, "GetListForConversionTo", g_modName)
 
         End Try
     End Function

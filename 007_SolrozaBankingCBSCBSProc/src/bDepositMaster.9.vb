@@ -122,7 +122,7 @@ JUMP:
                 GiveRateChangeEffect = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GiveRateChangeEffect", g_modName)
+            Throw LANVOVEXError(ex, "GiveRateChangeEffect", g_modName)
         Finally
             mDepositMaster = Nothing
             mChangeHistory = Nothing
@@ -140,7 +140,7 @@ JUMP:
             DepositHistory = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GiveRateChangeEffect", g_modName)
+            Throw LANVOVEXError(ex, "GiveRateChangeEffect", g_modName)
         End Try
     End Function
 
@@ -150,7 +150,7 @@ JUMP:
             mDeposit = New dDepositmaster
             Return mDeposit.GetUnAuthorisedCustodyList(pBranchId, pSpr)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedCustodyList", g_modName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedCustodyList", g_modName)
         Finally
             mDeposit = Nothing
         End Try
@@ -173,7 +173,7 @@ JUMP:
                 Return dt
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedRevokeList", g_modName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedRevokeList", g_modName)
         Finally
             dt = Nothing
             mDeposit = Nothing
@@ -239,7 +239,7 @@ JUMP:
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "PassRejectTrn", g_modName)
+            Throw LANVOVEXError(ex, "PassRejectTrn", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -272,7 +272,7 @@ JUMP:
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidCustody", g_modName)
+            Throw LANVOVEXError(ex, "IsValidCustody", g_modName)
         Finally
             mDeposit = Nothing
             dt = Nothing
@@ -293,7 +293,7 @@ JUMP:
                 IsValidRevoke = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidRevoke", g_modName)
+            Throw LANVOVEXError(ex, "IsValidRevoke", g_modName)
         Finally
             mDeposit = Nothing
             dt = Nothing
@@ -314,7 +314,7 @@ JUMP:
                 Return dt
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForRevoke", g_modName)
+            Throw LANVOVEXError(ex, "GetListForRevoke", g_modName)
         Finally
             mDeposit = Nothing
             dt = Nothing
@@ -331,7 +331,7 @@ JUMP:
 
             GetDepHistData = dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDepHistData", g_modName)
+            Throw LANVOVEXError(ex, "GetDepHistData", g_modName)
         Finally
             mDeposit = Nothing
 

@@ -180,7 +180,7 @@ Public Class bDepositRatePatternFixedFloat : Inherits BusinessCommon
         Catch ex As Exception
             ' Any failure stops the run at the current account; accounts handled before it
             ' keep their changes.
-            Throw VSTLError(ex, "ChangeRateforFixedFloat", "")
+            Throw LANVOVEXError(ex, "ChangeRateforFixedFloat", "")
         End Try
     End Function
     ''' <summary>
@@ -295,8 +295,8 @@ Public Class bDepositRatePatternFixedFloat : Inherits BusinessCommon
             objRepaySch = Nothing
         Catch ex As Exception
             ' Rows written before a failure stay written; the error is passed up through
-            ' VSTLError.
-            Throw VSTLError(ex, "GenerateNewSchd", "")
+            ' LANVOVEXError.
+            Throw LANVOVEXError(ex, "GenerateNewSchd", "")
         End Try
     End Function
 
@@ -546,7 +546,7 @@ Public Class bDepositRatePatternFixedFloat : Inherits BusinessCommon
             Me.UptoMonth10 = VB.IIf(IsDBNull(rsTemp.Item("Upto10")), 0, rsTemp.Item("Upto10"))
             Me.UptoRate10 = VB.IIf(IsDBNull(rsTemp.Item("Rate10")), 0, rsTemp.Item("Rate10"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
 
     End Sub
@@ -555,7 +555,7 @@ Public Class bDepositRatePatternFixedFloat : Inherits BusinessCommon
         Try
             Dim rsTemp As DataRow
             ' Only the first row is filled; a table with no rows makes this throw, and the
-            ' error is passed up through VSTLError.
+            ' error is passed up through LANVOVEXError.
             rsTemp = rsMain.Rows(0)
             ' Zero and empty values are written as DBNull, so a step left at 0 is stored as
             ' NULL and comes back as 0 through FillProperties.
@@ -583,7 +583,7 @@ Public Class bDepositRatePatternFixedFloat : Inherits BusinessCommon
             rsTemp.Item("Upto10") = VB.IIf(Me.UptoMonth10 = 0, System.DBNull.Value, Me.UptoMonth10)
             rsTemp.Item("Rate10") = VB.IIf(Me.UptoRate10 = 0, System.DBNull.Value, Me.UptoRate10)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -603,7 +603,7 @@ Public Class bDepositRatePatternFixedFloat : Inherits BusinessCommon
             GetRecord = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -638,7 +638,7 @@ Public Class bDepositRatePatternFixedFloat : Inherits BusinessCommon
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
 
     End Function
@@ -650,7 +650,7 @@ Public Class bDepositRatePatternFixedFloat : Inherits BusinessCommon
             GetList = objData.GetList()
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
     Public Function GetLoanFixedRateList() As DataTable
@@ -659,7 +659,7 @@ Public Class bDepositRatePatternFixedFloat : Inherits BusinessCommon
             GetLoanFixedRateList = objData.GetLoanFixedRateList()
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLoanFixedRateList", gModuleName)
+            Throw LANVOVEXError(ex, "GetLoanFixedRateList", gModuleName)
         End Try
     End Function
     Private Sub RecordChanges()
@@ -729,7 +729,7 @@ Public Class bDepositRatePatternFixedFloat : Inherits BusinessCommon
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
 
     End Sub

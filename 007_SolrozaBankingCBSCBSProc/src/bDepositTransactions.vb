@@ -7,7 +7,7 @@ Public Class bDepositTransactions
     Inherits Solroza.Banking.CBS.CBSProc.BusinessCommon
 
     ''' <summary>
-    ''' Passed to VSTLError together with the method name, so every rethrown error names this class.
+    ''' Passed to LANVOVEXError together with the method name, so every rethrown error names this class.
     ''' </summary>
     Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bDepositTransactions"
 
@@ -1392,7 +1392,7 @@ Public Class bDepositTransactions
                 ' column is read even when it is null. The chosen Object is converted to the
                 ' property's type on assignment, and a value out of range throws. For example, a
                 ' Scheme column holding 40000 does not fit a Short (-32768 to 32767), so it raises
-                ' an overflow that is rethrown through VSTLError.
+                ' an overflow that is rethrown through LANVOVEXError.
                 BranchCode = IIf(IsDBNull(.Rows(0).Item("BranchCode")), 0, .Rows(0).Item("BranchCode"))
                 ' Date columns keep DBNull.Value when null. This is why the date properties are
                 ' typed Object, not Date.
@@ -1524,14 +1524,14 @@ Public Class bDepositTransactions
         Catch excp As Exception
             ' Reading a column name the table lacks also raises here. A column rename needs the
             ' matching name changed both in this method and in FillRs.
-            Throw VSTLError(excp, "FillProperties", g_modName)
+            Throw LANVOVEXError(excp, "FillProperties", g_modName)
         Finally
         End Try
     End Sub
 
     ''' <summary>
     ''' Copies every property into rsMain.Rows(0); this is the reverse of FillProperties. It needs
-    ''' at least one row, or Rows(0) throws and the error is rethrown through VSTLError. Most
+    ''' at least one row, or Rows(0) throws and the error is rethrown through LANVOVEXError. Most
     ''' numeric and string fields are written as null when they are zero or empty. So a stored 0
     ''' does not survive a load and save: a PeriodDays of 0 loads as 0 and is written back as NULL.
     ''' </summary>
@@ -1694,7 +1694,7 @@ Public Class bDepositTransactions
         Catch excp As Exception
             ' If a column fails part way, the columns before it already hold the new values when
             ' the error is rethrown.
-            Throw VSTLError(excp, "FillRs", g_modName)
+            Throw LANVOVEXError(excp, "FillRs", g_modName)
         Finally
         End Try
     End Sub
@@ -1719,7 +1719,7 @@ Public Class bDepositTransactions
                 Return True
             End If
         Catch excp As Exception
-            Throw VSTLError(excp, "GetRecord", g_modName)
+            Throw LANVOVEXError(excp, "GetRecord", g_modName)
         Finally
             objDeposit = Nothing
         End Try
@@ -1742,7 +1742,7 @@ Public Class bDepositTransactions
                 Return True
             End If
         Catch excp As Exception
-            Throw VSTLError(excp, "GetRecordByDepAcNo", g_modName)
+            Throw LANVOVEXError(excp, "GetRecordByDepAcNo", g_modName)
         Finally
             objDeposit = Nothing
         End Try
@@ -1782,9 +1782,9 @@ Public Class bDepositTransactions
             Return objDeposit.InsertUpdateRecord(rsMain)
 
         Catch excp As Exception
-            ' Failures are rethrown through VSTLError, tagged with the method name and g_modName,
+            ' Failures are rethrown through LANVOVEXError, tagged with the method name and g_modName,
             ' so a caller sees them as exceptions, not as a False return.
-            Throw VSTLError(excp, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(excp, "InsertUpdateRecord", g_modName)
         Finally
             objDeposit = Nothing
         End Try

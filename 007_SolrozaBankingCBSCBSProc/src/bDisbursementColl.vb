@@ -80,7 +80,7 @@ Public Class bDisbursementColl
 			objNewMember = Nothing
 			Exit Function
 		Catch exc As Exception
-			Throw VSTLError(exc, "Add", g_modName)
+			Throw LANVOVEXError(exc, "Add", g_modName)
 		End Try
 	End Function
 	
@@ -106,7 +106,7 @@ Public Class bDisbursementColl
 			objGeneral = Nothing
 			Exit Sub
 		Catch exc As Exception
-			Throw VSTLError(exc, "GetRecords", g_modName)
+			Throw LANVOVEXError(exc, "GetRecords", g_modName)
 		End Try
 	End Sub
 	
@@ -140,7 +140,7 @@ Public Class bDisbursementColl
 				ret = Add(Val(arrCols(0)), Val(arrCols(1)), arrCols(2), Val(arrCols(3)), arrCols(4), Val(arrCols(5)), Val(arrCols(6)), Val(arrCols(7)), Val(arrCols(8)), Val(arrCols(9)), Val(arrCols(10)))
 			Next 
 		Catch exc As Exception
-			Throw VSTLError(exc, "FillCollection", g_modName)
+			Throw LANVOVEXError(exc, "FillCollection", g_modName)
 		End Try
 	End Sub
 	
@@ -163,7 +163,7 @@ Public Class bDisbursementColl
 			End If
 			Exit Sub
 		Catch exc As Exception
-			Throw VSTLError(exc, "RemoveContents", g_modName)
+			Throw LANVOVEXError(exc, "RemoveContents", g_modName)
 		End Try
 	End Sub
 	

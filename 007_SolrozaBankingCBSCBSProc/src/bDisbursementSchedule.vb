@@ -182,7 +182,7 @@ Partial Public Class bDisbursementSchedule
                 Me.NoFurtherDisb = IIf(IsDBNull(.Rows(0)("NoFurtherDisb")), 0, .Rows(0)("NoFurtherDisb"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -208,7 +208,7 @@ Partial Public Class bDisbursementSchedule
                 .Rows(0)("NoFurtherDisb") = Me.NoFurtherDisb
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -220,7 +220,7 @@ Partial Public Class bDisbursementSchedule
         Try
             Disbursement = New bDisbursementColl            'Initialize object reference
         Catch ex As Exception
-            Throw VSTLError(ex, "Class_Initialize_Renamed", g_modName)
+            Throw LANVOVEXError(ex, "Class_Initialize_Renamed", g_modName)
         End Try
     End Sub
     '''Without using Shared Contructor, VB.NET making default contructor to Nothing(Blank)
@@ -246,7 +246,7 @@ Partial Public Class bDisbursementSchedule
             End If
             MyRs = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
 
     End Function
@@ -285,7 +285,7 @@ Partial Public Class bDisbursementSchedule
             Return InsertUpdateRecord
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -323,7 +323,7 @@ Partial Public Class bDisbursementSchedule
                 GoTo NoUpdate
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
         End Try
 
 NoUpdate:
@@ -334,7 +334,7 @@ NoUpdate:
             mrs = New dDisbursementSchedule
             GetList = mrs.GetList(Acno)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         End Try
     End Function
 
@@ -346,7 +346,7 @@ NoUpdate:
 
             src = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveContents", g_modName)
+            Throw LANVOVEXError(ex, "RemoveContents", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -407,7 +407,7 @@ NoUpdate:
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidNewDisbursement", g_modName)
+            Throw LANVOVEXError(ex, "IsValidNewDisbursement", g_modName)
         End Try
     End Function
 
@@ -467,7 +467,7 @@ NoUpdate:
             Accounts = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidNewDisbMain", g_modName)
+            Throw LANVOVEXError(ex, "IsValidNewDisbMain", g_modName)
         End Try
     End Function
 
@@ -519,7 +519,7 @@ NoUpdate:
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateUsedAmountInSchd", g_modName)
+            Throw LANVOVEXError(ex, "UpdateUsedAmountInSchd", g_modName)
         End Try
     End Function
 
@@ -559,7 +559,7 @@ NoUpdate:
                 rsDisbSchd = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "ReverseUsedAmtInSchd", g_modName)
+            Throw LANVOVEXError(ex, "ReverseUsedAmtInSchd", g_modName)
         End Try
     End Function
 
@@ -600,7 +600,7 @@ NoUpdate:
             myDisbSchedule = Nothing
             rsDisbSchd = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "ReverseDisbAmountInSchd", g_modName)
+            Throw LANVOVEXError(ex, "ReverseDisbAmountInSchd", g_modName)
         End Try
     End Function
 
@@ -646,7 +646,7 @@ NoUpdate:
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "ReverseDisbSchdCorrDetails", g_modName)
+            Throw LANVOVEXError(ex, "ReverseDisbSchdCorrDetails", g_modName)
         End Try
 
     End Function
@@ -809,7 +809,7 @@ NoUpdate:
                 myDailyTrn.InsertUpdateRecord(DataUpdateEnum.Add)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateDisbVoucher", g_modName)
+            Throw LANVOVEXError(ex, "GenerateDisbVoucher", g_modName)
         Finally
             ' Runs on every exit, including the early Exit Function paths, so the transaction
             ' object is always disposed.

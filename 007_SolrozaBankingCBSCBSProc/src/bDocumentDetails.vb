@@ -218,7 +218,7 @@ Public Class bDocumentDetails
             End With
         Catch ex As Exception
             ' The method and module names are passed on with the error so it can be traced.
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -253,7 +253,7 @@ Public Class bDocumentDetails
                 .Rows(0)("Supervisor") = VB.IIf(Supervisor = 0, DBNull.Value, Supervisor)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -274,7 +274,7 @@ Public Class bDocumentDetails
             End If
             ds = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -313,7 +313,7 @@ Public Class bDocumentDetails
             ' The caller gets the data layer's success flag unchanged.
             InsertUpdateRecord = ret
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 End Class

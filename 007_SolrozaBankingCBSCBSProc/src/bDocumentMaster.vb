@@ -233,7 +233,7 @@ Public Class bDocumentMaster
 				CustBankDocument = IIf(IsDBNull(.Rows(0)("CustBankDocument")), 0, .Rows(0)("CustBankDocument"))
 			End With
 		Catch ex As Exception
-			Throw VSTLError(ex, "FillProperties", g_modName)
+			Throw LANVOVEXError(ex, "FillProperties", g_modName)
 		End Try
 	End Sub
 	
@@ -265,7 +265,7 @@ Public Class bDocumentMaster
 				.Rows(0)("CustBankDocument") = CustBankDocument
 			End With
 		Catch ex As Exception
-			Throw VSTLError(ex, "FillRs", g_modName)
+			Throw LANVOVEXError(ex, "FillRs", g_modName)
 		End Try
 	End Sub
 	
@@ -287,7 +287,7 @@ Public Class bDocumentMaster
 			End If
 			rsData = Nothing
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetRecord", g_modName)
+			Throw LANVOVEXError(ex, "GetRecord", g_modName)
 		End Try
 	End Function
 	
@@ -324,7 +324,7 @@ Public Class bDocumentMaster
 			If InsertUpdateRecord Then
 			End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+			Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
 		End Try
 	End Function
 	
@@ -341,7 +341,7 @@ Public Class bDocumentMaster
 			
 			Exit Function
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetDocumentList", g_modName)
+			Throw LANVOVEXError(ex, "GetDocumentList", g_modName)
 		End Try
 	End Function
 	
@@ -354,7 +354,7 @@ Public Class bDocumentMaster
 		Try
 			GetDescription = (New dDocumentMaster).GetDescription(AutoNo)
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetDescription", g_modName)
+			Throw LANVOVEXError(ex, "GetDescription", g_modName)
 		End Try
 	End Function
 	
@@ -379,7 +379,7 @@ Public Class bDocumentMaster
 
 			rsData = Nothing
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetRecordCustBankDocu", g_modName)
+			Throw LANVOVEXError(ex, "GetRecordCustBankDocu", g_modName)
 		End Try
 	End Function
 

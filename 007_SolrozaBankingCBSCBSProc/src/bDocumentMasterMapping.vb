@@ -269,7 +269,7 @@ Public Class bDocumentMasterMapping
             ' Reads row 0 only, so rsMain must hold at least one row. Null columns become 0.
             ' Because IIf returns Object and Option Strict is off, each value is converted to the
             ' property type on assignment. A value that does not fit, such as more than 32767 in a
-            ' Short property, raises an exception, which is rethrown through VSTLError.
+            ' Short property, raises an exception, which is rethrown through LANVOVEXError.
             Auto_Renamed = IIf(IsDBNull(rs.Rows(0).Item("Auto")), 0, rs.Rows(0).Item("Auto"))
             SecurityNature = IIf(IsDBNull(rs.Rows(0).Item("SecurityNature")), 0, rs.Rows(0).Item("SecurityNature"))
             Document1Id = IIf(IsDBNull(rs.Rows(0).Item("Document1Id")), 0, rs.Rows(0).Item("Document1Id"))
@@ -300,7 +300,7 @@ Public Class bDocumentMasterMapping
             rs = Nothing
 
         Catch excep As Exception
-            Throw VSTLError(excep, "FillProperties", g_modName)
+            Throw LANVOVEXError(excep, "FillProperties", g_modName)
 
         End Try
     End Sub
@@ -349,7 +349,7 @@ Public Class bDocumentMasterMapping
             rs = Nothing
 
         Catch excep As Exception
-            Throw VSTLError(excep, "FillProperties", g_modName)
+            Throw LANVOVEXError(excep, "FillProperties", g_modName)
 
         End Try
     End Sub
@@ -376,7 +376,7 @@ Public Class bDocumentMasterMapping
             obj = Nothing
 
         Catch excep As Exception
-            Throw VSTLError(excep, "GetRecord", g_modName)
+            Throw LANVOVEXError(excep, "GetRecord", g_modName)
 
         End Try
 
@@ -402,7 +402,7 @@ Public Class bDocumentMasterMapping
             obj = Nothing
 
         Catch excep As Exception
-            Throw VSTLError(excep, "GetRecordBySecurityNature", g_modName)
+            Throw LANVOVEXError(excep, "GetRecordBySecurityNature", g_modName)
 
         End Try
 
@@ -448,7 +448,7 @@ Public Class bDocumentMasterMapping
             Return bRet
 
         Catch excep As Exception
-            Throw VSTLError(excep, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(excep, "InsertUpdateRecord", g_modName)
 
         End Try
 
@@ -485,7 +485,7 @@ Public Class bDocumentMasterMapping
             IsValidMain = True
 
         Catch excep As Exception
-            Throw VSTLError(excep, "IsValidMain", g_modName)
+            Throw LANVOVEXError(excep, "IsValidMain", g_modName)
 
         End Try
     End Function
@@ -510,7 +510,7 @@ Public Class bDocumentMasterMapping
             obj = Nothing
 
         Catch excep As Exception
-            Throw VSTLError(excep, "GetRecordBySecNatBanCustDocu", g_modName)
+            Throw LANVOVEXError(excep, "GetRecordBySecNatBanCustDocu", g_modName)
 
         End Try
 

@@ -4,13 +4,13 @@ Option Explicit On
 
 ''' <summary>
 ''' Business object for one document-receive record against an account limit. It keeps the record in
-''' rsMain between a load and a save, and wraps data layer errors through VSTLError.
+''' rsMain between a load and a save, and wraps data layer errors through LANVOVEXError.
 ''' </summary>
 Public Class bDocumentReceiveMaster
     Inherits BusinessCommon
 
     ''' <summary>
-    ''' Module name passed to VSTLError to identify this class in rethrown errors.
+    ''' Module name passed to LANVOVEXError to identify this class in rethrown errors.
     ''' </summary>
     Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bDocumentReceiveMaster"
 
@@ -274,7 +274,7 @@ Public Class bDocumentReceiveMaster
     ''' Copies only the first row into the properties. Nulls become 0 for numbers and "" for
     ''' strings, and stay DBNull for the three dates. With Option Strict Off the IIf result is
     ''' converted on assignment, so a LimitNo or SecurityNature above 32767 raises an overflow,
-    ''' which is rethrown through VSTLError.
+    ''' which is rethrown through LANVOVEXError.
     ''' </summary>
     Private Sub FillProperties()
         Dim rsTemp As DataTable
@@ -308,7 +308,7 @@ Public Class bDocumentReceiveMaster
             Reason = IIf(IsDBNull(rsTemp.Rows(0).Item("Reason")), "", rsTemp.Rows(0).Item("Reason"))
             rsTemp = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -344,7 +344,7 @@ Public Class bDocumentReceiveMaster
                 .Rows(0).Item("Reason") = IIf(Reason = "", System.DBNull.Value, Reason)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -363,7 +363,7 @@ Public Class bDocumentReceiveMaster
             End If
             objMain = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -383,7 +383,7 @@ Public Class bDocumentReceiveMaster
             objMain = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAcno_Limit", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordByAcno_Limit", g_modName)
         End Try
     End Function
 
@@ -420,7 +420,7 @@ Public Class bDocumentReceiveMaster
             InsertUpdateRecord = blnReturn
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -441,7 +441,7 @@ Public Class bDocumentReceiveMaster
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByAcno", g_modName)
+            Throw LANVOVEXError(ex, "GetListByAcno", g_modName)
         End Try
     End Function
 
@@ -512,7 +512,7 @@ Public Class bDocumentReceiveMaster
             objAccount = Nothing
             objLimitAccount = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidMain", g_modName)
+            Throw LANVOVEXError(ex, "IsValidMain", g_modName)
         End Try
     End Function
 
@@ -524,7 +524,7 @@ Public Class bDocumentReceiveMaster
             ' not turned into Nothing.
             Return objDocumentReceiveMaster.GetPendingDocumentDetails(pAcNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPendingDocumentDetails", g_modName)
+            Throw LANVOVEXError(ex, "GetPendingDocumentDetails", g_modName)
         End Try
 
     End Function

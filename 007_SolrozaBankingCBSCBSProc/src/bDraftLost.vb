@@ -453,7 +453,7 @@ Public Class bDraftLost
     ''' Copies Rows(0) of rsMain into the properties, so callers must check that a row exists first.
     ''' Null numbers become 0 and null strings become "". Integer columns go through implicit
     ''' narrowing, so a value outside Int16 throws OverflowException, which is rethrown through
-    ''' VSTLError.
+    ''' LANVOVEXError.
     ''' </summary>
     Private Sub FillProperties()
         Dim Rs As DataTable
@@ -507,7 +507,7 @@ Public Class bDraftLost
             Rs = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
     Private Sub FillRs()
@@ -615,7 +615,7 @@ Public Class bDraftLost
             Rs.Rows(0).Item("CashierAuto") = Me.mvarCashierAuto
             Rs = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -632,7 +632,7 @@ Public Class bDraftLost
             mChargeSubPat = New bChargesSubPattern
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Class_Initialize_Renamed", g_modName)
+            Throw LANVOVEXError(ex, "Class_Initialize_Renamed", g_modName)
         End Try
     End Sub
 
@@ -665,7 +665,7 @@ Public Class bDraftLost
             End If
             objDraftLost = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -696,7 +696,7 @@ Public Class bDraftLost
             objDraftLost = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordOnInstNo", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordOnInstNo", g_modName)
         End Try
     End Function
 
@@ -726,7 +726,7 @@ Public Class bDraftLost
             End With
             objBranchMaster = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetLastRemitTransNo", g_modName)
+            Throw LANVOVEXError(ex, "fGetLastRemitTransNo", g_modName)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef UpdateMode As Enums.EnumClass.DataUpdateEnum) As Boolean
@@ -863,7 +863,7 @@ Public Class bDraftLost
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
 ExitProc:
         Exit Function
@@ -972,7 +972,7 @@ ExitProc:
 
 ExitProc:
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -1024,7 +1024,7 @@ ExitProc:
             objDDPaid = Nothing
             objTrnRemitDetails = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "fCanDDBeLost", g_modName)
+            Throw LANVOVEXError(ex, "fCanDDBeLost", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -1179,7 +1179,7 @@ ExitProc:
             objDB_TrnRemit = Nothing
             rsDB = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "fIsDDCancalable", g_modName)
+            Throw LANVOVEXError(ex, "fIsDDCancalable", g_modName)
         End Try
 
     End Function
@@ -1230,7 +1230,7 @@ ExitProc:
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "fIsDDReversable", g_modName)
+            Throw LANVOVEXError(ex, "fIsDDReversable", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -1291,7 +1291,7 @@ ExitProc:
             End If
 ExitProc:
         Catch ex As Exception
-            Throw VSTLError(ex, "fIsBCReversable", g_modName)
+            Throw LANVOVEXError(ex, "fIsBCReversable", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -1419,7 +1419,7 @@ ExitProc:
             objDB_TrnRemit = Nothing
             rsDB = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "fIsBCPOCancalable", g_modName)
+            Throw LANVOVEXError(ex, "fIsBCPOCancalable", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -1460,7 +1460,7 @@ ExitProc:
             objDraftLost = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordOnBatch", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordOnBatch", g_modName)
         End Try
 ExitProc:
 
@@ -1550,7 +1550,7 @@ ExitProc:
 
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "fMarkPOCancelRevalAutho", g_modName)
+            Throw LANVOVEXError(ex, "fMarkPOCancelRevalAutho", g_modName)
         End Try
     End Function
 
@@ -1580,7 +1580,7 @@ ExitProc:
             GetSysCalcCharges = pFolioCharges
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSysCalcCharges", g_modName)
+            Throw LANVOVEXError(ex, "GetSysCalcCharges", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -1700,7 +1700,7 @@ ExitProc:
                 End With
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "PostAcEntryForStopPayChg", g_modName)
+            Throw LANVOVEXError(ex, "PostAcEntryForStopPayChg", g_modName)
         End Try
 ExitProc:
     End Function
@@ -1726,7 +1726,7 @@ ExitProc:
             End If
             objChargesSubPattern = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "getChargesDesc", g_modName)
+            Throw LANVOVEXError(ex, "getChargesDesc", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -1746,7 +1746,7 @@ ExitProc:
                 GoTo ExitProc
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBranchList", g_modName)
+            Throw LANVOVEXError(ex, "GetBranchList", g_modName)
         Finally
             objConstituentBranch = Nothing
         End Try

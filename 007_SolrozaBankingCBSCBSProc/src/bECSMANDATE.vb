@@ -13,7 +13,7 @@ Partial Public Class bECSMANDATE
 	''' </summary>
 	Dim rsMain As New DataTable
 	''' <summary>
-	''' This name is passed to VSTLError by every method to identify where an error came from.
+	''' This name is passed to LANVOVEXError by every method to identify where an error came from.
 	''' </summary>
 	Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bECSMandate"
 	Dim blnPass, blnReject As Boolean
@@ -334,7 +334,7 @@ Partial Public Class bECSMANDATE
                 GetRecord = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 	
@@ -404,7 +404,7 @@ Partial Public Class bECSMANDATE
             DelDate = IIf(IsDBNull(RsTemp.Rows(0).Item("DelDate")), DBNull.Value, RsTemp.Rows(0).Item("DelDate"))
             RsTemp = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
 	End Sub
 	''' <summary>
@@ -488,12 +488,12 @@ Partial Public Class bECSMANDATE
 
             RsTemp = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
 
     End Sub
 	''' <summary>
-	''' Any failure is rethrown through VSTLError with this method's name.
+	''' Any failure is rethrown through LANVOVEXError with this method's name.
 	''' </summary>
 	Public Function InsertUpdateRecord(ByRef UpdateMode As DataUpdateEnum) As Boolean
 		bFieldsUpdated = False
@@ -572,7 +572,7 @@ Partial Public Class bECSMANDATE
             InsertUpdateRecord = blnrecordExists
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -588,7 +588,7 @@ Partial Public Class bECSMANDATE
         Try
             GenerateMandateNo = objData.GenerateMandateNo(mvarAcNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateMandateNo", gModuleName)
+            Throw LANVOVEXError(ex, "GenerateMandateNo", gModuleName)
         Finally
             objData = Nothing
         End Try

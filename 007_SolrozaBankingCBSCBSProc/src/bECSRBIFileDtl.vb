@@ -276,9 +276,9 @@ Partial Public Class bECSRBIFileDtl : Inherits BusinessCommon
                 GetRecord = False
             End If
         Catch ex As Exception
-            ' Errors leave as the exception VSTLError returns, tagged with this method and module
+            ' Errors leave as the exception LANVOVEXError returns, tagged with this method and module
             ' name. Every method here follows the same pattern.
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -297,7 +297,7 @@ Partial Public Class bECSRBIFileDtl : Inherits BusinessCommon
             GetRecordForAutho = oData.GetRecord(strSql)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForAutho", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordForAutho", gModuleName)
         End Try
     End Function
     Public Function GetRecordForAutho(ByVal mBranchCode As Integer, ByVal mAuto As Integer) As Boolean
@@ -313,7 +313,7 @@ Partial Public Class bECSRBIFileDtl : Inherits BusinessCommon
                 GetRecordForAutho = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForAutho", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordForAutho", gModuleName)
         End Try
     End Function
     Public Function GetRecordForGlobalAutho(ByVal mBranchCode As Integer, ByVal IsForDisplay As Boolean, ByVal mIsCredit As Boolean, ByVal mOperator As String) As DataTable
@@ -351,7 +351,7 @@ Partial Public Class bECSRBIFileDtl : Inherits BusinessCommon
             GetRecordForGlobalAutho = oDailyTrans.GetRecord(strSql)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForGlobalAutho", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordForGlobalAutho", gModuleName)
         End Try
     End Function
     Private Sub FillProperties()
@@ -394,7 +394,7 @@ Partial Public Class bECSRBIFileDtl : Inherits BusinessCommon
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -440,7 +440,7 @@ Partial Public Class bECSRBIFileDtl : Inherits BusinessCommon
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -506,7 +506,7 @@ Partial Public Class bECSRBIFileDtl : Inherits BusinessCommon
             InsertUpdateRecord = UpdateFlag
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             oData = Nothing
         End Try
@@ -538,7 +538,7 @@ Partial Public Class bECSRBIFileDtl : Inherits BusinessCommon
                 Return 1
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetNextAuto", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -737,7 +737,7 @@ Partial Public Class bECSRBIFileDtl : Inherits BusinessCommon
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateECSTransaction", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateECSTransaction", gModuleName)
 
         Finally
             oDailyTrans = Nothing
@@ -755,7 +755,7 @@ Partial Public Class bECSRBIFileDtl : Inherits BusinessCommon
             markECSAuthorised = oLod.markECSAuthorised(mauto, mBranchCode, mvarSupervisor, mReject, mReason, pReturnCharges)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "markECSAuthorised", gModuleName)
+            Throw LANVOVEXError(ex, "markECSAuthorised", gModuleName)
         Finally
             oLod = Nothing
         End Try
@@ -767,7 +767,7 @@ Partial Public Class bECSRBIFileDtl : Inherits BusinessCommon
             GetECSReturnReason = oLoad.GetECSReturnReason(mIsCredit)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetECSReturnReason", gModuleName)
+            Throw LANVOVEXError(ex, "GetECSReturnReason", gModuleName)
         Finally
             oLoad = Nothing
         End Try
@@ -907,7 +907,7 @@ Partial Public Class bECSRBIFileDtl : Inherits BusinessCommon
             oDailyTrans.InsertUpdateRecord(UpdateMode)
             GenerateECSreturnChargesVoucher = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateECSreturnChargesVoucher", gModuleName)
+            Throw LANVOVEXError(ex, "GenerateECSreturnChargesVoucher", gModuleName)
 
         Finally
             oDailyTrans = Nothing
@@ -945,7 +945,7 @@ Partial Public Class bECSRBIFileDtl : Inherits BusinessCommon
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "AddRecToPendingCharges", gModuleName)
+            Throw LANVOVEXError(ex, "AddRecToPendingCharges", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -1022,7 +1022,7 @@ Partial Public Class bECSRBIFileDtl : Inherits BusinessCommon
             GenerateReturnVoucher = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateReturnVoucher", gModuleName)
+            Throw LANVOVEXError(ex, "GenerateReturnVoucher", gModuleName)
         Finally
             oDailyTrans = Nothing
         End Try
@@ -1115,7 +1115,7 @@ Partial Public Class bECSRBIFileDtl : Inherits BusinessCommon
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckUserMandate", gModuleName)
+            Throw LANVOVEXError(ex, "CheckUserMandate", gModuleName)
         Finally
             oECS = Nothing
             rs = Nothing
@@ -1136,7 +1136,7 @@ markOK:
             GenerateECSReturnAscii = oData.GenerateECSReturnAscii(pBranchCode, toBrCode, pTrnDate, pCrDr)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateECSReturnAscii", gModuleName)
+            Throw LANVOVEXError(ex, "GenerateECSReturnAscii", gModuleName)
         Finally
             oData = Nothing
         End Try

@@ -145,8 +145,8 @@ Public Class bECSRBIFileHdr : Inherits BusinessCommon
                 Return False
             End If
         Catch ex As Exception
-            ' Errors are rethrown through VSTLError with the method and module name.
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            ' Errors are rethrown through LANVOVEXError with the method and module name.
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -172,7 +172,7 @@ Public Class bECSRBIFileHdr : Inherits BusinessCommon
                 End With
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -203,7 +203,7 @@ Public Class bECSRBIFileHdr : Inherits BusinessCommon
                 End With
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -280,7 +280,7 @@ Public Class bECSRBIFileHdr : Inherits BusinessCommon
             bFieldsUpdated = False
             InsertUpdateRecord = bResult
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             oECSRBIFileHDR = Nothing
         End Try
@@ -294,7 +294,7 @@ Public Class bECSRBIFileHdr : Inherits BusinessCommon
         Try
             IsValid = True
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         End Try
     End Function
 
@@ -323,7 +323,7 @@ Public Class bECSRBIFileHdr : Inherits BusinessCommon
                 checkAlreadyImported = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "checkAlreadyImported", gModuleName)
+            Throw LANVOVEXError(ex, "checkAlreadyImported", gModuleName)
         Finally
             rs = Nothing
             dataext = Nothing

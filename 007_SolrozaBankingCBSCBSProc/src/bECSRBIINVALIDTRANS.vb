@@ -294,7 +294,7 @@ Public Class bECSRBIINVALIDTRANS
 
             ' Wraps any failure with the method and module name, so callers get the wrapped error
             ' rather than a False result.
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
 
         End Try
 
@@ -340,7 +340,7 @@ Public Class bECSRBIINVALIDTRANS
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
 
         End Try
 
@@ -387,7 +387,7 @@ Public Class bECSRBIINVALIDTRANS
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
 
         End Try
 
@@ -464,7 +464,7 @@ Public Class bECSRBIINVALIDTRANS
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 
         Finally
 

@@ -179,7 +179,7 @@ Public Class bECSTransactions
                 GetRecord = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -209,7 +209,7 @@ Public Class bECSTransactions
                 DepNo = IIf(IsDBNull(.Rows(0).Item("DepNo")), 0, .Rows(0).Item("DepNo"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -249,7 +249,7 @@ Public Class bECSTransactions
                 .Rows(0).Item("DepNo") = DepNo
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -320,7 +320,7 @@ Public Class bECSTransactions
             ' The flag is cleared so the next call starts fresh.
             bFieldsUpdated = False
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -333,7 +333,7 @@ Public Class bECSTransactions
         Try
             GenerateAutoNo = objData.GenerateAutoNo()
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateAutoNo", gModuleName)
+            Throw LANVOVEXError(ex, "GenerateAutoNo", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -346,7 +346,7 @@ Public Class bECSTransactions
         Try
             GetList = objData.GetRecord(strsql)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             objData = Nothing
         End Try

@@ -6,7 +6,7 @@ Imports Solroza.Banking.CBS.CBSData
 ''' <summary>
 ''' Holds one detail row of an imported external file, keyed by branch, header and SrNo, and
 ''' forwards listing, authorising and rejecting of unauthorised rows to dExternalFileDtl. Errors
-''' from every method are rethrown through VSTLError with the method name and module.
+''' from every method are rethrown through LANVOVEXError with the method name and module.
 ''' </summary>
 Public Class bExternalFileDtl
     Inherits BusinessCommon
@@ -229,7 +229,7 @@ Public Class bExternalFileDtl
                 TDBatchNumber = IIf(IsDBNull(.Rows(0)("TDBatchNumber")), 0, .Rows(0)("TDBatchNumber"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)                'ver 2.6
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)                'ver 2.6
         End Try
     End Sub
 
@@ -263,7 +263,7 @@ Public Class bExternalFileDtl
                 .Rows(0)("TDBatchNumber") = IIf(TDBatchNumber = 0, DBNull.Value, TDBatchNumber)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)                'ver 2.6
+            Throw LANVOVEXError(ex, "FillRs", g_modName)                'ver 2.6
         End Try
     End Sub
 
@@ -283,7 +283,7 @@ Public Class bExternalFileDtl
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)                'ver 2.6
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)                'ver 2.6
         Finally
             objData = Nothing
         End Try
@@ -315,7 +315,7 @@ Public Class bExternalFileDtl
             objData = Nothing
             Return returnValue
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)                'ver 2.6
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)                'ver 2.6
         End Try
     End Function
 
@@ -330,7 +330,7 @@ Public Class bExternalFileDtl
             objData = New dExternalFileDtl
             Return objData.GetRSUnAutho(pExtFileHdrAuto, pBranchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRSUnAutho", g_modName)                  'ver 2.6
+            Throw LANVOVEXError(ex, "GetRSUnAutho", g_modName)                  'ver 2.6
         Finally
             objData = Nothing
         End Try
@@ -343,7 +343,7 @@ Public Class bExternalFileDtl
             objData = New dExternalFileDtl
             Return objData.UpdateUnAutho(pSpr, pHdrAuto, pBranchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateUnAutho", g_modName)                   'ver 2.6
+            Throw LANVOVEXError(ex, "UpdateUnAutho", g_modName)                   'ver 2.6
         Finally
             objData = Nothing
         End Try
@@ -358,7 +358,7 @@ Public Class bExternalFileDtl
             objData = New dExternalFileDtl
             Return objData.RejectRecords(pSpr, pHdrAuto, pBranchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "RejectRecords", g_modName)              'ver 2.6
+            Throw LANVOVEXError(ex, "RejectRecords", g_modName)              'ver 2.6
         Finally
             objData = Nothing
         End Try

@@ -182,7 +182,7 @@ Public Class bExternalFileHdr
                 Me.TDBatchNumber = IIf(IsDBNull(.Rows(0)("TDBatchNumber")), 0, .Rows(0)("TDBatchNumber"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         Finally
 
         End Try
@@ -213,7 +213,7 @@ Public Class bExternalFileHdr
                 .Rows(0)("TDBatchNumber") = IIf(Me.TDBatchNumber = 0, System.DBNull.Value, Me.TDBatchNumber)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         Finally
 
         End Try
@@ -232,7 +232,7 @@ Public Class bExternalFileHdr
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -242,7 +242,7 @@ Public Class bExternalFileHdr
 
             CheckFileStatus = oData.CheckFileStatus(pFileName)
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckFileStatus", g_modName)
+            Throw LANVOVEXError(ex, "CheckFileStatus", g_modName)
         End Try
     End Function
 
@@ -277,7 +277,7 @@ Public Class bExternalFileHdr
             End If
             InsertUpdateRecord = blnResult
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -296,7 +296,7 @@ Public Class bExternalFileHdr
             GetList = rsList
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         Finally
             oData = Nothing
             rsList = Nothing
@@ -315,7 +315,7 @@ Public Class bExternalFileHdr
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAutho", g_modName)
+            Throw LANVOVEXError(ex, "GetListForAutho", g_modName)
         Finally
             oData = Nothing
 

@@ -57,7 +57,7 @@ Public Class bExternalLocation
                 Me.LangId = IIf(IsDBNull(.Rows(0)("LangId")), "", .Rows(0)("LangId"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         Finally
 
         End Try
@@ -76,7 +76,7 @@ Public Class bExternalLocation
                 .Rows(0)("LangId") = IIf(strLangId = "", System.DBNull.Value, strLangId)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         Finally
 
         End Try
@@ -91,7 +91,7 @@ Public Class bExternalLocation
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -126,7 +126,7 @@ Public Class bExternalLocation
             End If
             InsertUpdateRecord = blnResult
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -165,7 +165,7 @@ Public Class bExternalLocation
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", g_modName)
+            Throw LANVOVEXError(ex, "RecordChanges", g_modName)
 
         End Try
     End Sub
@@ -178,7 +178,7 @@ Public Class bExternalLocation
             GetList = oData.GetList
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         Finally
             oData = Nothing
 

@@ -259,7 +259,7 @@ Public Class bFDBranchStock : Inherits BusinessCommon
                 LastReceiptNumber = IIf(IsDBNull(.Rows(0).Item("LastReceiptNumber")), 0, .Rows(0).Item("LastReceiptNumber"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -294,7 +294,7 @@ Public Class bFDBranchStock : Inherits BusinessCommon
                 .Rows(0).Item("LastReceiptNumber") = IIf(LastReceiptNumber = 0, DBNull.Value, LastReceiptNumber)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -311,7 +311,7 @@ Public Class bFDBranchStock : Inherits BusinessCommon
             FillProperties()
             GetRecord = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -341,7 +341,7 @@ Public Class bFDBranchStock : Inherits BusinessCommon
             If InsertUpdateRecord Then
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -397,7 +397,7 @@ Public Class bFDBranchStock : Inherits BusinessCommon
                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0459") & "|"
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
         End Try
     End Function
 
@@ -429,7 +429,7 @@ Public Class bFDBranchStock : Inherits BusinessCommon
                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0467") & "|"
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidWithHOStock", g_modName)
+            Throw LANVOVEXError(ex, "IsValidWithHOStock", g_modName)
         Finally
             objFDStock = Nothing
         End Try
@@ -454,7 +454,7 @@ Public Class bFDBranchStock : Inherits BusinessCommon
                 GetListForAuthorisation = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthorisation", g_modName)
+            Throw LANVOVEXError(ex, "GetListForAuthorisation", g_modName)
         Finally
             rsRecord = Nothing
             objData = Nothing
@@ -481,7 +481,7 @@ Public Class bFDBranchStock : Inherits BusinessCommon
                 GetListToMarkReceived = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToMarkReceived", g_modName)
+            Throw LANVOVEXError(ex, "GetListToMarkReceived", g_modName)
         Finally
             rsRecord = Nothing
             objData = Nothing
@@ -497,7 +497,7 @@ Public Class bFDBranchStock : Inherits BusinessCommon
                 MarkAsStockReceived = InsertUpdateRecord(DataUpdateEnum.dUpdate)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkAsStockReceived", g_modName)
+            Throw LANVOVEXError(ex, "MarkAsStockReceived", g_modName)
         End Try
     End Function
 
@@ -527,7 +527,7 @@ Public Class bFDBranchStock : Inherits BusinessCommon
                 PassReject = InsertUpdateRecord(DataUpdateEnum.dUpdate)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "PassReject", g_modName)
+            Throw LANVOVEXError(ex, "PassReject", g_modName)
         End Try
     End Function
 
@@ -537,7 +537,7 @@ Public Class bFDBranchStock : Inherits BusinessCommon
             objData = New dFDBranchStock
             IsReceiptAlphaNumberValid = objData.IsReceiptAlphaNumberValid(pBranchCode, pReceiptAlpha, pReceiptNumber)
         Catch ex As Exception
-            Throw VSTLError(ex, "IsReceiptAlphaNumberValid", g_modName)
+            Throw LANVOVEXError(ex, "IsReceiptAlphaNumberValid", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -549,7 +549,7 @@ Public Class bFDBranchStock : Inherits BusinessCommon
             objData = New dFDBranchStock
             IsReceiptAlphaNumberLast = objData.IsReceiptAlphaNumberLast(pBranchCode, pReceiptAlpha, pReceiptNumber)
         Catch ex As Exception
-            Throw VSTLError(ex, "IsReceiptAlphaNumberLast", g_modName)
+            Throw LANVOVEXError(ex, "IsReceiptAlphaNumberLast", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -590,7 +590,7 @@ Public Class bFDBranchStock : Inherits BusinessCommon
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkAsStockOver", g_modName)
+            Throw LANVOVEXError(ex, "MarkAsStockOver", g_modName)
         Finally
             rsRecord = Nothing
             objData = Nothing
@@ -617,7 +617,7 @@ Public Class bFDBranchStock : Inherits BusinessCommon
             pRefReceiptNumber = rsRecord.Rows(0).Item("StartingNo")
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextAvailableSeriesForBranchScheme", g_modName)
+            Throw LANVOVEXError(ex, "GetNextAvailableSeriesForBranchScheme", g_modName)
         Finally
             objData = Nothing
             rsRecord = Nothing
@@ -634,7 +634,7 @@ Public Class bFDBranchStock : Inherits BusinessCommon
             objData = New dFDBranchStock
             GetListByScheme = objData.GetRecord(pScheme, sQuery, Nothing)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByScheme", g_modName)
+            Throw LANVOVEXError(ex, "GetListByScheme", g_modName)
         Finally
             objData = Nothing
         End Try

@@ -341,7 +341,7 @@ Public Class bFDEstimatedInterest
             dtData.Columns.Add("GenAcno", GetType(String))
             '----------------------------------------------------Transaction Details---------------------------------------------------
         Catch ex As Exception
-            Throw VSTLError(ex, "New", g_modName)
+            Throw LANVOVEXError(ex, "New", g_modName)
         End Try
     End Sub
     ''' <summary>
@@ -394,7 +394,7 @@ Public Class bFDEstimatedInterest
 
             dtData.Rows.Add(mRow)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
     ''' <summary>
@@ -499,7 +499,7 @@ Public Class bFDEstimatedInterest
             Return mTmpResult
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetInterest", g_modName)
+            Throw LANVOVEXError(ex, "GetInterest", g_modName)
         Finally
             cFD = Nothing
         End Try
@@ -590,7 +590,7 @@ Public Class bFDEstimatedInterest
 
             GetProvisionDueDate = pDateDue
         Catch ex As Exception
-            Throw VSTLError(ex, "GetProvisionDueDate", g_modName)
+            Throw LANVOVEXError(ex, "GetProvisionDueDate", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -611,7 +611,7 @@ Public Class bFDEstimatedInterest
             End If
             Return mFlag
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateFDIntthroughECS", g_modName)
+            Throw LANVOVEXError(ex, "GenerateFDIntthroughECS", g_modName)
         Finally
             cActypes = Nothing
         End Try
@@ -701,7 +701,7 @@ Public Class bFDEstimatedInterest
 
             GetReport = dtData
         Catch ex As Exception
-            Throw VSTLError(ex, "GetReport", g_modName)
+            Throw LANVOVEXError(ex, "GetReport", g_modName)
         End Try
     End Function
 

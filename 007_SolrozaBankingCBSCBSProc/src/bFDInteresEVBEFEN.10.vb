@@ -9,7 +9,7 @@ Partial Public Class bFDInteresEVBEFEN
     Inherits BusinessCommon
 
     ''' <summary>
-    ''' Passed to VSTLError so wrapped errors name this class.
+    ''' Passed to LANVOVEXError so wrapped errors name this class.
     ''' </summary>
     Private Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bFDInteresEVBEFEN"
 
@@ -207,7 +207,7 @@ SkipTesting:
 ResumeHere:
             Return vFinalFiscal
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidForTDSCalculation", g_modName)
+            Throw LANVOVEXError(ex, "IsValidForTDSCalculation", g_modName)
         End Try
         'instead of length for 20000 the limit amount is getting compared to find out what is to b taking
     End Function
@@ -345,7 +345,7 @@ ResumeHere:
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RevertWrongRDIntPostingVouchers", g_modName)
+            Throw LANVOVEXError(ex, "RevertWrongRDIntPostingVouchers", g_modName)
         End Try
 
     End Function
@@ -452,7 +452,7 @@ ResumeHere:
 
             Return False
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidTDScalcForProjection", g_modName)
+            Throw LANVOVEXError(ex, "IsValidTDScalcForProjection", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -483,7 +483,7 @@ ResumeHere:
                 Return .InsertUpdateRecord(DataUpdateEnum.Insert)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateFDIntthroughECS", g_modName)
+            Throw LANVOVEXError(ex, "GenerateFDIntthroughECS", g_modName)
         Finally
             mBusLogic = Nothing
         End Try
@@ -496,7 +496,7 @@ ResumeHere:
         Try
             Return mdAccounts.GetAcCurrency(pAcno)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAccountCurrency", g_modName)
+            Throw LANVOVEXError(ex, "GetAccountCurrency", g_modName)
         Finally
             mdAccounts = Nothing
         End Try

@@ -59,7 +59,7 @@ Partial Public Class bFDInteresEVBEFEN
             vdtTdsData = Nothing
             Return vBlnReturn
         Catch ex As Exception
-            Throw VSTLError(ex, "IsTDSApplicable", g_modName)
+            Throw LANVOVEXError(ex, "IsTDSApplicable", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -146,7 +146,7 @@ Partial Public Class bFDInteresEVBEFEN
             SqlStr = "update dailytransactions set status = 1  where type = 77 and crdr = 3 and status =0 "
             objdepositMaster.ExecuteStringQuery(SqlStr)
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateSinglePayorder", g_modName)
+            Throw LANVOVEXError(ex, "GenerateSinglePayorder", g_modName)
         End Try
     End Function
 
@@ -346,7 +346,7 @@ Partial Public Class bFDInteresEVBEFEN
 
             Return TotalDepSlabArea
         Catch ex As Exception
-            Throw VSTLError(ex, "GetInterest", "frmFDIntCalcRateSlabWise")
+            Throw LANVOVEXError(ex, "GetInterest", "frmFDIntCalcRateSlabWise")
         End Try
     End Function
 

@@ -400,7 +400,7 @@ continue_at_noMaturityDate:
             Return Nothing
         Catch ex As Exception
             ' Errors are wrapped under the name CalculateInt with this module's name.
-            Throw VSTLError(ex, "CalculateInt", g_modName)
+            Throw LANVOVEXError(ex, "CalculateInt", g_modName)
         End Try
 
     End Function

@@ -133,7 +133,7 @@ Partial Public Class bFDInteresEVBEFEN
             End If
         Catch ex As Exception
             ' The error is rethrown wrapped with the method and module names.
-            Throw basGen.VSTLError(ex, "UpdateDepositMst", g_modName)
+            Throw basGen.LANVOVEXError(ex, "UpdateDepositMst", g_modName)
         End Try
 
     End Function
@@ -152,7 +152,7 @@ Partial Public Class bFDInteresEVBEFEN
                 Return CDate(objAc.AccountMaster.CrInterestApplDate)
             End If
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetLastIntProvApplyDate", g_modName)
+            Throw basGen.LANVOVEXError(ex, "GetLastIntProvApplyDate", g_modName)
         End Try
 
     End Function
@@ -164,7 +164,7 @@ Partial Public Class bFDInteresEVBEFEN
             Dim TotalIntAmount As Decimal = objDepoMst.GetTotalIntAppliedInAcNo(pAcNo, False)
             Return TotalIntAmount
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetTotalIntAppliedInAcNo", g_modName)
+            Throw basGen.LANVOVEXError(ex, "GetTotalIntAppliedInAcNo", g_modName)
         Finally
             objDepoMst = Nothing
         End Try

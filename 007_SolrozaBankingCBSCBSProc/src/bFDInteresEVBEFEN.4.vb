@@ -457,9 +457,9 @@ Partial Public Class bFDInteresEVBEFEN
             ApplyIntForAc = Nothing
             Exit Function
         Catch ex As Exception
-            ' Any failure is rethrown through VSTLError tagged with this method name, so no
+            ' Any failure is rethrown through LANVOVEXError tagged with this method name, so no
             ' partial result is returned.
-            Throw VSTLError(ex, "ApplyIntForAc", g_modName)
+            Throw LANVOVEXError(ex, "ApplyIntForAc", g_modName)
         End Try
     End Function
 

@@ -91,7 +91,7 @@ Partial Public Class bFDInteresEVBEFEN
             rsDepositmaster = Nothing
             Return vblnIsTDSApplicable
         Catch ex As Exception
-            Throw VSTLError(ex, "IsTDSApplicable", g_modName)
+            Throw LANVOVEXError(ex, "IsTDSApplicable", g_modName)
         End Try
     End Function
 
@@ -232,7 +232,7 @@ Partial Public Class bFDInteresEVBEFEN
             PostAcForProv = bResult
             objTran = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "PostAcForProv", g_modName)
+            Throw LANVOVEXError(ex, "PostAcForProv", g_modName)
         End Try
 
     End Function
@@ -320,7 +320,7 @@ Partial Public Class bFDInteresEVBEFEN
             objTran = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PostForPartyProv", g_modName)
+            Throw LANVOVEXError(ex, "PostForPartyProv", g_modName)
         End Try
 
     End Function
@@ -375,7 +375,7 @@ Partial Public Class bFDInteresEVBEFEN
             objTran = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PostForApply", g_modName)
+            Throw LANVOVEXError(ex, "PostForApply", g_modName)
         End Try
 
     End Function
@@ -504,7 +504,7 @@ Partial Public Class bFDInteresEVBEFEN
 CummPaidAplyExit:
             objTran = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "PostForCummPaidApply", g_modName)
+            Throw LANVOVEXError(ex, "PostForCummPaidApply", g_modName)
         End Try
     End Function
 

@@ -197,7 +197,7 @@ ExitForPaying:
                             ' The trailing "|" leaves one empty element after Split, so the loop
                             ' stops at UBound - 1. For example, "101^50^...|102^50^..." becomes
                             ' three elements, of which two are used. A record with fewer than ten
-                            ' fields throws, and the error is rethrown through VSTLError.
+                            ' fields throws, and the error is rethrown through LANVOVEXError.
                             vstrMultipleAcNo = vstrMultipleAcNo & "|"
                             aAcNoPCT = Split(vstrMultipleAcNo, "|")
 
@@ -358,7 +358,7 @@ ExitForMember:
 
             objTrans = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "PostForCummPartyApply", g_modName)
+            Throw LANVOVEXError(ex, "PostForCummPartyApply", g_modName)
         End Try
 ExitForProc:
     End Function
@@ -410,7 +410,7 @@ ExitForProc:
 
             objTrans = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "PostAggAcForApply", g_modName)
+            Throw LANVOVEXError(ex, "PostAggAcForApply", g_modName)
         End Try
     End Function
 
@@ -432,7 +432,7 @@ ExitForProc:
             RaiseEvent PrintData("------------------------------------------------------------------------------------------------------------------------------------------")
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PrintHeading", g_modName)
+            Throw LANVOVEXError(ex, "PrintHeading", g_modName)
         End Try
     End Function
 
@@ -466,7 +466,7 @@ ExitForProc:
             vCurDepProduct = VB6.Format(vCurDepProduct, "##############.00")
             ' Each amount is right-aligned in a fixed column: 17 wide for the product, 15 for the
             ' others. Text longer than the column gives Space a negative count, which raises an
-            ' error that is rethrown through VSTLError.
+            ' error that is rethrown through LANVOVEXError.
             S1 = S1 & Space(17 - Len(VB6.Format(vCurDepProduct, "##############.00"))) & VB6.Format(vCurDepProduct, "##############.00") & " "
 
             vCurIntDue = VB6.Format(vCurIntDue, "##############.00")
@@ -479,7 +479,7 @@ ExitForProc:
             S1 = S1 & Space(15 - Len(VB6.Format(vCurIntOpen, "##############.00"))) & VB6.Format(vCurIntOpen, "##############.00") & " "
             RaiseEvent PrintData(S1)
         Catch ex As Exception
-            Throw VSTLError(ex, "PrintTotals", g_modName)
+            Throw LANVOVEXError(ex, "PrintTotals", g_modName)
         End Try
 
     End Function

@@ -58,7 +58,7 @@ Partial Public Class bFDInteresEVBEFEN
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Maturity", g_modName)
+            Throw LANVOVEXError(ex, "Maturity", g_modName)
         End Try
     End Function
 
@@ -74,7 +74,7 @@ Partial Public Class bFDInteresEVBEFEN
             GetFloatRateForDatenPatNo = ltmpFloatRate
             objFDInterestRate = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFloatRateForDatenPatNo", g_modName)
+            Throw LANVOVEXError(ex, "GetFloatRateForDatenPatNo", g_modName)
         End Try
     End Function
 
@@ -121,7 +121,7 @@ Partial Public Class bFDInteresEVBEFEN
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "AddRecToTDSMaster", g_modName)
+            Throw LANVOVEXError(ex, "AddRecToTDSMaster", g_modName)
         End Try
 
     End Function
@@ -163,7 +163,7 @@ Partial Public Class bFDInteresEVBEFEN
             System.Windows.Forms.Application.DoEvents()
             System.Windows.Forms.Application.DoEvents()
         Catch ex As Exception
-            Throw VSTLError(ex, "DayBeginFDInt", g_modName)
+            Throw LANVOVEXError(ex, "DayBeginFDInt", g_modName)
         End Try
     End Function
 
@@ -209,7 +209,7 @@ Partial Public Class bFDInteresEVBEFEN
             End If
             CheckDateForCalculation = True
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckDateForCalculation", g_modName)
+            Throw LANVOVEXError(ex, "CheckDateForCalculation", g_modName)
         End Try
     End Function
 
@@ -237,7 +237,7 @@ Partial Public Class bFDInteresEVBEFEN
             LDay(12) = 31
 
         Catch ex As Exception
-            Throw VSTLError(ex, "New()", g_modName)
+            Throw LANVOVEXError(ex, "New()", g_modName)
         End Try
 
     End Sub
@@ -250,7 +250,7 @@ Partial Public Class bFDInteresEVBEFEN
             ltmpAcString = mvarIntPayDtls.FetchIntMatPayAcNoPct(pAcNo, objDeposit.DepositNumber, True, False)
             fGetMultipleIntAplAc = ltmpAcString
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetMultipleIntAplAc", g_modName)
+            Throw LANVOVEXError(ex, "fGetMultipleIntAplAc", g_modName)
         End Try
     End Function
 
@@ -282,7 +282,7 @@ Partial Public Class bFDInteresEVBEFEN
             objBalances = Nothing
             GetMinBalBetweenDate = lTmpMinBal
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMinBalBetweenDate", g_modName)
+            Throw LANVOVEXError(ex, "GetMinBalBetweenDate", g_modName)
         End Try
     End Function
 
@@ -314,7 +314,7 @@ Partial Public Class bFDInteresEVBEFEN
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "ChkDailyProdWithCtrl", g_modName)
+            Throw LANVOVEXError(ex, "ChkDailyProdWithCtrl", g_modName)
         End Try
     End Function
 

@@ -597,7 +597,7 @@ Partial Public Class bFDInteresEVBEFEN
             Return Nothing
         Catch ex As Exception
             ' The error is rethrown wrapped with the procedure and module names.
-            Throw VSTLError(ex, "CalcProvForAcNonDayBegin", g_modName)
+            Throw LANVOVEXError(ex, "CalcProvForAcNonDayBegin", g_modName)
         End Try
 
     End Function
@@ -608,7 +608,7 @@ Partial Public Class bFDInteresEVBEFEN
             Return Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "OpenLogFile", g_modName)
+            Throw LANVOVEXError(ex, "OpenLogFile", g_modName)
         End Try
     End Function
 

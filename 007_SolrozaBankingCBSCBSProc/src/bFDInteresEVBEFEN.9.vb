@@ -53,7 +53,7 @@ Partial Public Class bFDInteresEVBEFEN
             GetTillDate = mUpToDate
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTillDate", g_modName)
+            Throw LANVOVEXError(ex, "GetTillDate", g_modName)
         End Try
 
 
@@ -64,7 +64,7 @@ Partial Public Class bFDInteresEVBEFEN
         Try
             GetPreMatureIntRate = FindRate(objDeposit.InterestPattern, objDeposit.DepositDate, objDeposit.DepositAmount, objDeposit.PreMatureMonths, objDeposit.PreMatureDays, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPreMatureIntRate", g_modName)
+            Throw LANVOVEXError(ex, "GetPreMatureIntRate", g_modName)
         End Try
 
     End Function
@@ -80,7 +80,7 @@ Partial Public Class bFDInteresEVBEFEN
 
             FindRate = 0.0!
         Catch ex As Exception
-            Throw VSTLError(ex, "FDInterestRate", g_modName)
+            Throw LANVOVEXError(ex, "FDInterestRate", g_modName)
         End Try
 
     End Function
@@ -163,7 +163,7 @@ BMonth:
             CalcDailyDepInt = mTotalIntAmt
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CalcDailyDepInt", g_modName)
+            Throw LANVOVEXError(ex, "CalcDailyDepInt", g_modName)
         End Try
 
     End Function
@@ -260,7 +260,7 @@ BMonth:
             CalcRDDepInt = mTotalIntAmt
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CalcRDDepInt", g_modName)
+            Throw LANVOVEXError(ex, "CalcRDDepInt", g_modName)
         End Try
 
     End Function
@@ -301,7 +301,7 @@ BMonth:
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CalcRDDepInt", g_modName)
+            Throw LANVOVEXError(ex, "CalcRDDepInt", g_modName)
         End Try
 
     End Function
@@ -423,7 +423,7 @@ BMonth:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidForTDSCalculation", g_modName)
+            Throw LANVOVEXError(ex, "IsValidForTDSCalculation", g_modName)
         End Try
 
     End Function
@@ -510,7 +510,7 @@ BMonth:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidTDScalcForNewAc", g_modName)
+            Throw LANVOVEXError(ex, "IsValidTDScalcForNewAc", g_modName)
         End Try
 
     End Function

@@ -486,7 +486,7 @@ Partial Public Class bFDInteresEVBEFEN
 
             ' The error is wrapped with the method name and g_modName so the failing routine can
             ' be traced.
-            Throw VSTLError(ex, "CalculateInt", g_modName)
+            Throw LANVOVEXError(ex, "CalculateInt", g_modName)
 
         End Try
 

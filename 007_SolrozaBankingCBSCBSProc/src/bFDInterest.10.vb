@@ -14,7 +14,7 @@ Partial Public Class bFDInterest
     Private Function OpenLogFile() As Object 'Opens the log file
         Try
         Catch ex As Exception
-            Throw VSTLError(ex, "OpenLogFile", g_modName)
+            Throw LANVOVEXError(ex, "OpenLogFile", g_modName)
         End Try
     End Function
 
@@ -58,7 +58,7 @@ Partial Public Class bFDInterest
             End If
             GetTillDate = WorkingDt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTillDate", g_modName)
+            Throw LANVOVEXError(ex, "GetTillDate", g_modName)
         End Try
     End Function
 
@@ -69,7 +69,7 @@ Partial Public Class bFDInterest
             GetPreMatureIntRate = FindRate(objDeposit.InterestPattern, objDeposit.DepositDate, objDeposit.DepositAmount,
                                             objDeposit.PreMatureMonths, objDeposit.PreMatureDays, True)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPreMatureIntRate", g_modName)
+            Throw LANVOVEXError(ex, "GetPreMatureIntRate", g_modName)
         End Try
     End Function
 
@@ -80,7 +80,7 @@ Partial Public Class bFDInterest
             objBFDIR = New bFDInterestRate
             FindRate = objBFDIR.GetInterestRate(iPattern, dDate, dAmount, iDays, iMonths, iGetPreMatureRate)
         Catch ex As Exception
-            Throw VSTLError(ex, "FDInterestRate", g_modName)
+            Throw LANVOVEXError(ex, "FDInterestRate", g_modName)
         Finally
             objBFDIR = Nothing
         End Try
@@ -204,7 +204,7 @@ Partial Public Class bFDInterest
             CalcDailyDepInt = ldecCalcInt
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "CalcDailyDepInt", g_modName)
+            Throw LANVOVEXError(ex, "CalcDailyDepInt", g_modName)
         End Try
     End Function
 
@@ -336,7 +336,7 @@ Partial Public Class bFDInterest
             CalcRDDepInt = AmountRoundOff(CalcRDDepInt, objAcTypeBr.CreditInterestRoundOff, False)
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "CalcRDDepInt", g_modName)
+            Throw LANVOVEXError(ex, "CalcRDDepInt", g_modName)
         End Try
     End Function
 
@@ -368,7 +368,7 @@ Partial Public Class bFDInterest
                 pCurRetDuePrincipal = CDec(lCnt) * objDeposit.InstallmentAmount
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "CalcRDDepInt", g_modName)
+            Throw LANVOVEXError(ex, "CalcRDDepInt", g_modName)
         End Try
     End Function
 
@@ -453,7 +453,7 @@ Partial Public Class bFDInterest
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidForTDSCalculation", g_modName)
+            Throw LANVOVEXError(ex, "IsValidForTDSCalculation", g_modName)
 
         Finally
             dcommon = Nothing
@@ -507,7 +507,7 @@ Partial Public Class bFDInterest
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidForTDSCalculationNew", g_modName)
+            Throw LANVOVEXError(ex, "IsValidForTDSCalculationNew", g_modName)
 
         Finally
             dcommon = Nothing
@@ -585,7 +585,7 @@ Partial Public Class bFDInterest
             dcommon = Nothing
             rs = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidTDScalcForNewAc", g_modName)
+            Throw LANVOVEXError(ex, "IsValidTDScalcForNewAc", g_modName)
         End Try
     End Function
 

@@ -1,12 +1,12 @@
 Imports VB = Microsoft.VisualBasic
-Imports iCBSBusiness.bBankParameters
+Imports Solroza.Banking.CBS.CBSProc.bBankParameters
 Imports Solroza.Banking.CBS.Enums.EnumClass
 Imports Solroza.Banking.CBS.CBSData
 Imports System.Data.SqlClient
 Imports Functions.UserRights
-Imports iCBSBusiness.bAccountMaster
+Imports Solroza.Banking.CBS.CBSProc.bAccountMaster
 Imports iCBSBusiness.bCommon
-Imports iCBSBusiness.bDailyTransactions
+Imports Solroza.Banking.CBS.CBSProc.bDailyTransactions
 Imports iCBSBusiness.bCustomerMaster
 Imports iCBSBusiness.bLoanMaster
 Partial Public Class bFDInterest
@@ -209,7 +209,7 @@ Partial Public Class bFDInterest
             ' "limit not reached".
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "FindFiscal", g_modName)
+            Throw LANVOVEXError(ex, "FindFiscal", g_modName)
         End Try
     End Function
 
@@ -354,7 +354,7 @@ Partial Public Class bFDInterest
             RevertWrongRDIntPostingVouchers = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RevertWrongRDIntPostingVouchers", g_modName)
+            Throw LANVOVEXError(ex, "RevertWrongRDIntPostingVouchers", g_modName)
         End Try
 
     End Function
@@ -469,7 +469,7 @@ Partial Public Class bFDInterest
             aRSOverDue = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidTDScalcForProjection", g_modName)
+            Throw LANVOVEXError(ex, "IsValidTDScalcForProjection", g_modName)
         End Try
 
     End Function

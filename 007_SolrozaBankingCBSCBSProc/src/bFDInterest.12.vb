@@ -33,7 +33,7 @@ Partial Public Class bFDInterest
                 GenerateFDIntthroughECS = .InsertUpdateRecord(DataUpdateEnum.InsertData)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateFDIntthroughECS", g_modName)
+            Throw LANVOVEXError(ex, "GenerateFDIntthroughECS", g_modName)
         Finally
             mObjectECSclient = Nothing
         End Try
@@ -44,7 +44,7 @@ Partial Public Class bFDInterest
         Try
             GetAccountCurrency = objAccount.GetAcCurrency(pAcno)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAccountCurrency", g_modName)
+            Throw LANVOVEXError(ex, "GetAccountCurrency", g_modName)
         Finally
             objAccount = Nothing
         End Try
@@ -99,7 +99,7 @@ Partial Public Class bFDInterest
             objDeposit = Nothing
             dt = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "IsTDSApplicable", g_modName)
+            Throw LANVOVEXError(ex, "IsTDSApplicable", g_modName)
         End Try
     End Function
 
@@ -124,7 +124,7 @@ Partial Public Class bFDInterest
             dt = objInterest.GetAllClosedDepositForTDS(mCustNo, mRate, mForGetrRecOnly, pBranchCode)
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAllClosedDepositForTDScalc", g_modName)
+            Throw LANVOVEXError(ex, "GetAllClosedDepositForTDScalc", g_modName)
         End Try
     End Function
 
@@ -213,7 +213,7 @@ Partial Public Class bFDInterest
             End If
             objDaily = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "PostForCummPaidApplyForTDSCloseAc", g_modName)
+            Throw LANVOVEXError(ex, "PostForCummPaidApplyForTDSCloseAc", g_modName)
         End Try
     End Function
 End Class

@@ -330,7 +330,7 @@ ExitPostInt:
             vobjDailyTrans = Nothing
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "PostForCummPartyApplyForCloseAc", g_modName)
+            Throw LANVOVEXError(ex, "PostForCummPartyApplyForCloseAc", g_modName)
         End Try
     End Function
 
@@ -351,7 +351,7 @@ ExitPostInt:
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetConstBankCode", g_modName)
+            Throw LANVOVEXError(ex, "GetConstBankCode", g_modName)
         Finally
             objConstBank = Nothing
             tblConstBank = Nothing

@@ -702,7 +702,7 @@ ExitForClosure1:
         Catch ex As Exception
             ' The error is rethrown with the function and module name. Nothing in this function
             ' undoes entries already inserted.
-            Throw VSTLError(ex, "PostForCummPartyApplyNew", g_modName)
+            Throw LANVOVEXError(ex, "PostForCummPartyApplyNew", g_modName)
         Finally
             mAcType = Nothing
         End Try

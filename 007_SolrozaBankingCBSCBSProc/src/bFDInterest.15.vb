@@ -140,7 +140,7 @@ Partial Public Class bFDInterest
         Catch ex As Exception
             ' Any failure is rethrown wrapped under the name "CalculateInt"; postings done for
             ' earlier branches are not undone here.
-            Throw VSTLError(ex, "CalculateInt", g_modName)
+            Throw LANVOVEXError(ex, "CalculateInt", g_modName)
         End Try
     End Function
 

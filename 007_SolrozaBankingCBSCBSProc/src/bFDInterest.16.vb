@@ -561,7 +561,7 @@ Partial Public Class bFDInterest
         Catch ex As Exception
             ' Errors are wrapped with the method name and rethrown, so a failure reaches the
             ' caller as an exception rather than a False result.
-            Throw VSTLError(ex, "PostForCummPartyApplyNewFORDrINTGB", g_modName)
+            Throw LANVOVEXError(ex, "PostForCummPartyApplyNewFORDrINTGB", g_modName)
         Finally
             mAccounts = Nothing
         End Try

@@ -203,7 +203,7 @@ NextIn:
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CalcRDDepInt", g_modName)
+            Throw LANVOVEXError(ex, "CalcRDDepInt", g_modName)
         End Try
 
     End Function
@@ -253,7 +253,7 @@ NextIn:
 
         Catch ex As Exception
             ' The error is not rethrown, so a failed insert does not stop the caller.
-            VSTLError(ex, "GenerateDataForInterestNotApply", g_modName)
+            LANVOVEXError(ex, "GenerateDataForInterestNotApply", g_modName)
         End Try
     End Function
 
@@ -282,7 +282,7 @@ NextIn:
             Return lDecBonusRate
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBonusRate", g_modName)
+            Throw LANVOVEXError(ex, "GetBonusRate", g_modName)
         Finally
             objLoanDetails = Nothing
         End Try
@@ -452,7 +452,7 @@ NextIn:
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CalcRDDepIntForPELJPS", g_modName)
+            Throw LANVOVEXError(ex, "CalcRDDepIntForPELJPS", g_modName)
         End Try
 
     End Function

@@ -533,7 +533,7 @@ SkipCal:
 
         Catch Exp As Exception
             ' Errors are rethrown wrapped with the name CalculateInt.
-            Throw VSTLError(Exp, "CalculateInt", g_modName)
+            Throw LANVOVEXError(Exp, "CalculateInt", g_modName)
         End Try
     End Function
 #End Region

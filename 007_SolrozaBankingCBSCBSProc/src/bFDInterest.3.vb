@@ -152,7 +152,7 @@ Partial Public Class bFDInterest
             End With
         Catch ex As Exception
             ' Wraps the error with method and module names before rethrowing.
-            Throw VSTLError(ex, "UpdateDepositMst", g_modName)
+            Throw LANVOVEXError(ex, "UpdateDepositMst", g_modName)
         End Try
 
 
@@ -175,7 +175,7 @@ Partial Public Class bFDInterest
                 Return CDate(objAccounts.AccountMaster.CrInterestApplDate)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLastIntProvApplyDate", g_modName)
+            Throw LANVOVEXError(ex, "GetLastIntProvApplyDate", g_modName)
         End Try
     End Function
 
@@ -188,7 +188,7 @@ Partial Public Class bFDInterest
             objDeposit = New dDepositmaster
             GetTotalIntAppliedInAcNo = objDeposit.GetTotalIntAppliedInAcNo(pAcNo, blnCalTDS)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTotalIntAppliedInAcNo", g_modName)
+            Throw LANVOVEXError(ex, "GetTotalIntAppliedInAcNo", g_modName)
         Finally
             objDeposit = Nothing
         End Try

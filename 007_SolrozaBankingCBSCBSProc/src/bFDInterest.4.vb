@@ -936,9 +936,9 @@ NextDeposit:
             objTDSProjection = Nothing
             Return Nothing
         Catch ex As Exception
-            ' Every exception is wrapped by VSTLError with the routine and module names before it
+            ' Every exception is wrapped by LANVOVEXError with the routine and module names before it
             ' is thrown.
-            Throw VSTLError(ex, "ApplyIntForAc", g_modName)
+            Throw LANVOVEXError(ex, "ApplyIntForAc", g_modName)
         End Try
 
     End Function

@@ -5,7 +5,7 @@ Partial Public Class bFDInterest
     Inherits Solroza.Banking.CBS.CBSProc.BusinessCommon
 
     ''' <summary>
-    ''' This name is passed to VSTLError so that wrapped errors identify this class.
+    ''' This name is passed to LANVOVEXError so that wrapped errors identify this class.
     ''' </summary>
     Private Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bFDInterest"
     ''' <summary>
@@ -108,7 +108,7 @@ Partial Public Class bFDInterest
             pRetRate = vRetRate
             Return vblnIsTDSApp
         Catch ex As Exception
-            Throw VSTLError(ex, "IsTDSApplicable", g_modName)
+            Throw LANVOVEXError(ex, "IsTDSApplicable", g_modName)
         Finally
             objITax = Nothing
             objTDSEx = Nothing
@@ -267,7 +267,7 @@ Partial Public Class bFDInterest
             PostAcForProv = BlnResp
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PostAcForProv", g_modName)
+            Throw LANVOVEXError(ex, "PostAcForProv", g_modName)
         End Try
     End Function
 
@@ -351,7 +351,7 @@ Partial Public Class bFDInterest
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "PostForPartyProv", g_modName)
+            Throw LANVOVEXError(ex, "PostForPartyProv", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -402,7 +402,7 @@ Partial Public Class bFDInterest
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PostForApply", g_modName)
+            Throw LANVOVEXError(ex, "PostForApply", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -521,7 +521,7 @@ Partial Public Class bFDInterest
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "PostForCummPaidApply", g_modName)
+            Throw LANVOVEXError(ex, "PostForCummPaidApply", g_modName)
         End Try
     End Function
 

@@ -160,7 +160,7 @@ Partial Public Class bFDInterest
             objDailyTrans = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PostForCummPaidApply", g_modName)
+            Throw LANVOVEXError(ex, "PostForCummPaidApply", g_modName)
         End Try
     End Function
 #End Region

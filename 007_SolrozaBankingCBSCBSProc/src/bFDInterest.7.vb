@@ -578,7 +578,7 @@ NextItm:
     Catch ex As Exception
         ' Every error is wrapped with the method name and thrown again. Legs already inserted are
         ' not undone here.
-        Throw VSTLError(ex, "PostForCummPartyApply", g_modName)
+        Throw LANVOVEXError(ex, "PostForCummPartyApply", g_modName)
     Finally
         objAc = Nothing
     End Try

@@ -26,7 +26,7 @@ Partial Public Class bFDInterest
             RaiseEvent PrintData("                                        Frq  Days Prod Date        Prod.Amt                                   TDS Amt.           Mat. Date")
             RaiseEvent PrintData("------------------------------------------------------------------------------------------------------------------------------------------")
         Catch ex As Exception
-            Throw VSTLError(ex, "PrintHeading", g_modName)
+            Throw LANVOVEXError(ex, "PrintHeading", g_modName)
         End Try
     End Function
 
@@ -71,7 +71,7 @@ Partial Public Class bFDInterest
             RaiseEvent PrintData(vStr)
             PrintTotals = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "PrintTotals", g_modName)
+            Throw LANVOVEXError(ex, "PrintTotals", g_modName)
         End Try
     End Function
 
@@ -140,7 +140,7 @@ Partial Public Class bFDInterest
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "Maturity", g_modName)
+            Throw LANVOVEXError(ex, "Maturity", g_modName)
         End Try
     End Function
 
@@ -153,7 +153,7 @@ Partial Public Class bFDInterest
                                                                    pDepAmt, pDays, pMonths, pIntDate)
             objIntRate = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFloatRateForDatenPatNo", g_modName)
+            Throw LANVOVEXError(ex, "GetFloatRateForDatenPatNo", g_modName)
         End Try
     End Function
 
@@ -198,7 +198,7 @@ Partial Public Class bFDInterest
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "AddRecToTDSMaster", g_modName)
+            Throw LANVOVEXError(ex, "AddRecToTDSMaster", g_modName)
         End Try
     End Function
     Public Function DayBeginFDInt(ByVal pAcNo As Double, ByVal pDepositNo As Short, _
@@ -242,7 +242,7 @@ Partial Public Class bFDInterest
             System.Windows.Forms.Application.DoEvents()
             System.Windows.Forms.Application.DoEvents()
         Catch ex As Exception
-            Throw VSTLError(ex, "DayBeginFDInt", g_modName)
+            Throw LANVOVEXError(ex, "DayBeginFDInt", g_modName)
         End Try
     End Function
     Private Function CheckDateForCalculation(ByRef pRetFromDate As Date, ByRef pRetToDate As Date, ByVal pApplyDate As Date) As Boolean
@@ -296,7 +296,7 @@ Partial Public Class bFDInterest
 
             CheckDateForCalculation = True
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckDateForCalculation", g_modName)
+            Throw LANVOVEXError(ex, "CheckDateForCalculation", g_modName)
         End Try
     End Function
     Public Sub New()
@@ -317,7 +317,7 @@ Partial Public Class bFDInterest
             LDay(11) = 30
             LDay(12) = 31
         Catch ex As Exception
-            Throw VSTLError(ex, "New()", g_modName)
+            Throw LANVOVEXError(ex, "New()", g_modName)
         End Try
     End Sub
 
@@ -337,7 +337,7 @@ Partial Public Class bFDInterest
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetMultipleIntAplAc", g_modName)
+            Throw LANVOVEXError(ex, "fGetMultipleIntAplAc", g_modName)
         End Try
     End Function
     Private Function GetMinBalBetweenDate(ByVal pStartDate As Date, ByVal pEndDate As Date, ByVal pCutOffDate As Date, ByVal pdblAcNo As Double, Optional ByVal pIsForRD As Boolean = False, Optional ByVal pIsForDaily As Boolean = False) As Decimal
@@ -364,7 +364,7 @@ Partial Public Class bFDInterest
             GetMinBalBetweenDate = vCurMinBal
             objBalances = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMinBalBetweenDate", g_modName)
+            Throw LANVOVEXError(ex, "GetMinBalBetweenDate", g_modName)
         End Try
     End Function
 
@@ -396,7 +396,7 @@ Partial Public Class bFDInterest
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "ChkDailyProdWithCtrl", g_modName)
+            Throw LANVOVEXError(ex, "ChkDailyProdWithCtrl", g_modName)
         End Try
     End Function
 

@@ -557,7 +557,7 @@ Partial Public Class bFDInterest
 
         Catch ex As Exception
             ' Any error is rethrown, wrapped with this method's name.
-            Throw VSTLError(ex, "CalcProvForAcNonDayBegin", g_modName)
+            Throw LANVOVEXError(ex, "CalcProvForAcNonDayBegin", g_modName)
         End Try
 
     End Function

@@ -528,7 +528,7 @@ Partial Public Class bFDInterest
         Catch Ex As Exception
             ' Any failure is rethrown wrapped with the method and module names. Branches already
             ' posted are not undone here.
-            Throw VSTLError(Ex, "CalculateInt", g_modName)
+            Throw LANVOVEXError(Ex, "CalculateInt", g_modName)
         End Try
 
     End Function

@@ -185,7 +185,7 @@ FD:
             End With
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "FindFiscal", g_modName)
+            Throw LANVOVEXError(ex, "FindFiscal", g_modName)
         End Try
     End Function
 
@@ -300,7 +300,7 @@ FD:
             VDataMst = Nothing
             RevertWrongRDIntPostingVouchers = True
         Catch ex As Exception
-            Throw VSTLError(ex, THIS_PROC_NAME, g_modName)
+            Throw LANVOVEXError(ex, THIS_PROC_NAME, g_modName)
         End Try
     End Function
 
@@ -401,7 +401,7 @@ FD:
             dcommon = Nothing
             vrsAccounts = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidTDScalcForProjection", g_modName)
+            Throw LANVOVEXError(ex, "IsValidTDScalcForProjection", g_modName)
         End Try
     End Function
 #End Region
@@ -438,7 +438,7 @@ FD:
                 GenerateFDIntthroughECS = .InsertUpdateRecord(DataUpdateEnum.Create)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, THIS_PROC_NAME, g_modName)
+            Throw LANVOVEXError(ex, THIS_PROC_NAME, g_modName)
         Finally
             vobjECSTrn = Nothing
         End Try
@@ -456,7 +456,7 @@ FD:
             ' rethrown with this procedure's name.
             GetAccountCurrency = vClsAccounts.GetAcCurrency(pAcno)
         Catch ex As Exception
-            Throw VSTLError(ex, THIS_PROC_NAME, g_modName)
+            Throw LANVOVEXError(ex, THIS_PROC_NAME, g_modName)
         Finally
             vClsAccounts = Nothing
         End Try

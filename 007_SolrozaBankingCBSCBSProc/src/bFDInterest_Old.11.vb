@@ -63,7 +63,7 @@ Partial Public Class bFDInterest_Old
             mTable = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, mFunName, g_modName)
+            Throw LANVOVEXError(ex, mFunName, g_modName)
         End Try
     End Function
 
@@ -80,7 +80,7 @@ Partial Public Class bFDInterest_Old
             mTable = DbInterestProjection.GetAllClosedDepositForTDS(mCustId, mRate, False, 0)
             Return mTable
         Catch ex As Exception
-            Throw VSTLError(ex, mFunName, g_modName)
+            Throw LANVOVEXError(ex, mFunName, g_modName)
         End Try
     End Function
 
@@ -189,7 +189,7 @@ ExitPostForCummPaidApplyForTDSCloseAc:
             DbDaily = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, mFunName, g_modName)
+            Throw LANVOVEXError(ex, mFunName, g_modName)
         End Try
     End Function
 

@@ -308,7 +308,7 @@ NextRecord:
             End With
             objTxns = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "PostForCummPartyApplyForCloseAc", g_modName)
+            Throw LANVOVEXError(ex, "PostForCummPartyApplyForCloseAc", g_modName)
         End Try
         Return PostForCummPartyApplyForCloseAc
     End Function
@@ -329,7 +329,7 @@ NextRecord:
             GetConstBankCode = 0
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetConstBankCode", g_modName)
+            Throw LANVOVEXError(ex, "GetConstBankCode", g_modName)
         Finally
             objData = Nothing
             RsData = Nothing

@@ -467,7 +467,7 @@ Partial Public Class bFDInterest_Old
 
         Catch ex As Exception
             ' Any error is rethrown wrapped under the name CalculateInt.
-            Throw VSTLError(ex, "CalculateInt", g_modName)
+            Throw LANVOVEXError(ex, "CalculateInt", g_modName)
         End Try
     End Function
 

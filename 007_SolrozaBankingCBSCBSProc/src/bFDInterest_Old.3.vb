@@ -133,7 +133,7 @@ Partial Public Class bFDInterest_Old
             End If
         Catch ex As Exception
             ' The error is rethrown with the method and module name.
-            Throw VSTLError(ex, "UpdateDepositMst", g_modName)
+            Throw LANVOVEXError(ex, "UpdateDepositMst", g_modName)
         End Try
     End Function
 
@@ -151,7 +151,7 @@ Partial Public Class bFDInterest_Old
                 GetLastIntProvApplyDate = CDate(objAc.AccountMaster.CrInterestApplDate)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLastIntProvApplyDate", g_modName)
+            Throw LANVOVEXError(ex, "GetLastIntProvApplyDate", g_modName)
         End Try
     End Function
 
@@ -166,7 +166,7 @@ Partial Public Class bFDInterest_Old
             objDepMst = New Solroza.Banking.CBS.CBSData.dDepositmaster
             Return objDepMst.GetTotalIntAppliedInAcNo(pAcNo, False)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTotalIntAppliedInAcNo", g_modName)
+            Throw LANVOVEXError(ex, "GetTotalIntAppliedInAcNo", g_modName)
         Finally
             objDepMst = Nothing
         End Try

@@ -618,8 +618,8 @@ Partial Public Class bFDInterest_Old
             ' This always returns Nothing, so failures surface only as the wrapped exception.
             Return Nothing
         Catch ex As Exception
-            ' Every error is rethrown through VSTLError with this method's name and g_modName.
-            Throw VSTLError(ex, "ApplyIntForAc", g_modName)
+            ' Every error is rethrown through LANVOVEXError with this method's name and g_modName.
+            Throw LANVOVEXError(ex, "ApplyIntForAc", g_modName)
         End Try
     End Function
 

@@ -121,7 +121,7 @@ Partial Public Class bFDInterest_Old
             rsDepositMaster = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsTDSApplicable", g_modName)
+            Throw LANVOVEXError(ex, "IsTDSApplicable", g_modName)
         End Try
         ' The result is assigned after the Try block. Any failure is rethrown, wrapped with the
         ' method and module names, so no partial result is returned.
@@ -280,7 +280,7 @@ Partial Public Class bFDInterest_Old
             objDailyTrn = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, cMod, g_modName)
+            Throw LANVOVEXError(ex, cMod, g_modName)
         End Try
     End Function
 
@@ -379,7 +379,7 @@ Partial Public Class bFDInterest_Old
             objDailyTrn = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, cMod, g_modName)
+            Throw LANVOVEXError(ex, cMod, g_modName)
         End Try
     End Function
 
@@ -451,7 +451,7 @@ Partial Public Class bFDInterest_Old
             objDailyTrn = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, cMod, g_modName)
+            Throw LANVOVEXError(ex, cMod, g_modName)
         End Try
 
     End Function
@@ -595,7 +595,7 @@ ExitCloseProc:
 ExitProc:
 
         Catch ex As Exception
-            Throw VSTLError(ex, cMod, g_modName)
+            Throw LANVOVEXError(ex, cMod, g_modName)
         End Try
 
     End Function

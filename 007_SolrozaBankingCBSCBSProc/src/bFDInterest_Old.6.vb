@@ -474,7 +474,7 @@ ExitFunction:
             objDailyTran = Nothing
         Catch ex As Exception
             ' Rethrown with the function and module name attached.
-            Throw VSTLError(ex, "PostForCummPartyApply", g_modName)
+            Throw LANVOVEXError(ex, "PostForCummPartyApply", g_modName)
         End Try
     End Function
 #End Region

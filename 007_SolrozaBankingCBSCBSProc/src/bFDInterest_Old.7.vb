@@ -26,7 +26,7 @@ Partial Public Class bFDInterest_Old
             RaiseEvent PrintData("                                        Frq  Days Prod Date        Prod.Amt                                   TDS Amt.           Mat. Date")
             RaiseEvent PrintData("------------------------------------------------------------------------------------------------------------------------------------------")
         Catch ex As Exception
-            Throw VSTLError(ex, "PrintHeading", g_modName)
+            Throw LANVOVEXError(ex, "PrintHeading", g_modName)
         End Try
     End Function
     Private Function PrintTotals()
@@ -70,7 +70,7 @@ Partial Public Class bFDInterest_Old
 
             PrintTotals = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "PrintTotals", g_modName)
+            Throw LANVOVEXError(ex, "PrintTotals", g_modName)
         End Try
     End Function
 
@@ -106,7 +106,7 @@ Partial Public Class bFDInterest_Old
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "Maturity", g_modName)
+            Throw LANVOVEXError(ex, "Maturity", g_modName)
         End Try
     End Function
     Private Function GetFloatRateForDatenPatNo(ByVal piPatternNo As Short, ByVal pdepDate As Date, ByVal pDepAmt As Decimal, ByVal pDays As Short, ByVal pMonths As Short, ByVal pIntDate As Date) As Single
@@ -120,7 +120,7 @@ Partial Public Class bFDInterest_Old
             GetFloatRateForDatenPatNo = Result
             objFdIntRate = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFloatRateForDatenPatNo", g_modName)
+            Throw LANVOVEXError(ex, "GetFloatRateForDatenPatNo", g_modName)
         End Try
     End Function
 
@@ -166,7 +166,7 @@ Partial Public Class bFDInterest_Old
             End With
             objTDSMaster = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "AddRecToTDSMaster", g_modName)
+            Throw LANVOVEXError(ex, "AddRecToTDSMaster", g_modName)
         End Try
     End Function
 
@@ -216,7 +216,7 @@ Partial Public Class bFDInterest_Old
             System.Windows.Forms.Application.DoEvents()
             System.Windows.Forms.Application.DoEvents()
         Catch ex As Exception
-            Throw VSTLError(ex, "DayBeginFDInt", g_modName)
+            Throw LANVOVEXError(ex, "DayBeginFDInt", g_modName)
         End Try
     End Function
     Private Function CheckDateForCalculation(ByRef pRetFromDate As Date, ByRef pRetToDate As Date, ByVal pApplyDate As Date) As Boolean
@@ -275,7 +275,7 @@ Partial Public Class bFDInterest_Old
             End If
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckDateForCalculation", g_modName)
+            Throw LANVOVEXError(ex, "CheckDateForCalculation", g_modName)
         End Try
     End Function
 
@@ -298,7 +298,7 @@ Partial Public Class bFDInterest_Old
             LDay(11) = 30
             LDay(12) = 31
         Catch ex As Exception
-            Throw VSTLError(ex, "New()", g_modName)
+            Throw LANVOVEXError(ex, "New()", g_modName)
         End Try
     End Sub
 
@@ -319,7 +319,7 @@ Partial Public Class bFDInterest_Old
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, ConstModuleName, g_modName)
+            Throw LANVOVEXError(ex, ConstModuleName, g_modName)
         End Try
     End Function
     Private Function GetMinBalBetweenDate(ByVal pStartDate As Date, ByVal pEndDate As Date, ByVal pCutOffDate As Date, ByVal pdblAcNo As Double, Optional ByVal pIsForRD As Boolean = False, Optional pIsForDaily As Boolean = False) As Decimal
@@ -348,7 +348,7 @@ Partial Public Class bFDInterest_Old
             End If
             mobjBalTx = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMinBalBetweenDate", g_modName)
+            Throw LANVOVEXError(ex, "GetMinBalBetweenDate", g_modName)
         End Try
     End Function
 
@@ -381,7 +381,7 @@ Partial Public Class bFDInterest_Old
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "ChkDailyProdWithCtrl", g_modName)
+            Throw LANVOVEXError(ex, "ChkDailyProdWithCtrl", g_modName)
         End Try
     End Function
 

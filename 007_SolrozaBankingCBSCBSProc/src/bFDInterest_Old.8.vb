@@ -14,7 +14,7 @@ Partial Public Class bFDInterest_Old
     ''' For each deposit under pAcNo, this works out the interest from the day after the last
     ''' provision up to IntDate, or to the maturity date if that is earlier. It deducts tax where it
     ''' applies, prints two report lines and updates the deposit record. It always returns Nothing,
-    ''' and any error is rethrown through VSTLError.
+    ''' and any error is rethrown through LANVOVEXError.
     ''' </summary>
     Public Function CalcProvForAcNonDayBegin(ByVal pAcNo As Double) As Object
         Try
@@ -471,7 +471,7 @@ Partial Public Class bFDInterest_Old
 
             Return Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "CalcProvForAcNonDayBegin", g_modName)
+            Throw LANVOVEXError(ex, "CalcProvForAcNonDayBegin", g_modName)
         End Try
     End Function
 

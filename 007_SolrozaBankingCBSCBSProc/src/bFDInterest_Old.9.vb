@@ -24,7 +24,7 @@ Partial Public Class bFDInterest_Old
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "OpenLogFile", g_modName)
+            Throw LANVOVEXError(ex, "OpenLogFile", g_modName)
         End Try
 
     End Function
@@ -35,7 +35,7 @@ Partial Public Class bFDInterest_Old
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "WriteToLog", g_modName)
+            Throw LANVOVEXError(ex, "WriteToLog", g_modName)
         End Try
 
     End Function
@@ -45,7 +45,7 @@ Partial Public Class bFDInterest_Old
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "WriteToLog", g_modName)
+            Throw LANVOVEXError(ex, "WriteToLog", g_modName)
         End Try
 
     End Function
@@ -91,7 +91,7 @@ Partial Public Class bFDInterest_Old
             GetTillDate = i
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTillDate", g_modName)
+            Throw LANVOVEXError(ex, "GetTillDate", g_modName)
         End Try
     End Function
 
@@ -106,7 +106,7 @@ Partial Public Class bFDInterest_Old
                                         objDeposit.PreMatureDays, True)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPreMatureIntRate", g_modName)
+            Throw LANVOVEXError(ex, "GetPreMatureIntRate", g_modName)
         End Try
     End Function
 
@@ -126,7 +126,7 @@ Partial Public Class bFDInterest_Old
             FindRate = objInt.GetInterestRate(iPattern, dDate, dAmount, iDays, iMonths, iGetPreMatureRate)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FDInterestRate", g_modName)
+            Throw LANVOVEXError(ex, "FDInterestRate", g_modName)
         Finally
             objInt = Nothing
         End Try
@@ -275,7 +275,7 @@ Partial Public Class bFDInterest_Old
             CalcDailyDepInt = varRetValue
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CalcDailyDepInt", g_modName)
+            Throw LANVOVEXError(ex, "CalcDailyDepInt", g_modName)
         End Try
     End Function
 
@@ -439,7 +439,7 @@ Partial Public Class bFDInterest_Old
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CalcRDDepInt", g_modName)
+            Throw LANVOVEXError(ex, "CalcRDDepInt", g_modName)
 
         End Try
     End Function
@@ -481,7 +481,7 @@ Partial Public Class bFDInterest_Old
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CalcRDDepInt", g_modName)
+            Throw LANVOVEXError(ex, "CalcRDDepInt", g_modName)
         End Try
     End Function
 
@@ -609,7 +609,7 @@ Partial Public Class bFDInterest_Old
             dtData = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidForTDSCalculation", g_modName)
+            Throw LANVOVEXError(ex, "IsValidForTDSCalculation", g_modName)
         End Try
     End Function
 
@@ -702,7 +702,7 @@ Partial Public Class bFDInterest_Old
             dtData = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidTDScalcForNewAc", g_modName)
+            Throw LANVOVEXError(ex, "IsValidTDScalcForNewAc", g_modName)
         End Try
     End Function
 

@@ -484,7 +484,7 @@ Partial Public Class bFDInterest_Old
         Catch ex As Exception
             ' Any failure is rethrown wrapped with the method and module name, so postings
             ' already made for earlier branches are not undone here.
-            Throw VSTLError(ex, "CalculateInt", g_modName)
+            Throw LANVOVEXError(ex, "CalculateInt", g_modName)
         End Try
     End Function
 End Class

@@ -88,7 +88,7 @@ Public Class bFDODActivation
       rsTmp = objFDOD.GetListByCustNo(lgCustNo, strCurrency, 0, 0, workingdate, Margin, IsCustCrLineCheckingReq)
       Return rsTmp
     Catch ex As Exception
-      Throw VSTLError(ex, "GetDepositListByCustNo", g_modName)
+      Throw LANVOVEXError(ex, "GetDepositListByCustNo", g_modName)
     Finally
     End Try
 
@@ -147,7 +147,7 @@ Public Class bFDODActivation
       Call FillAcTypeIntParam()
 
     Catch ex As Exception
-      Throw VSTLError(ex, "IsValidFDODMain", g_modName)
+      Throw LANVOVEXError(ex, "IsValidFDODMain", g_modName)
     End Try
   End Function
 
@@ -183,7 +183,7 @@ Public Class bFDODActivation
       End With
       businessAccount = Nothing
     Catch ex As Exception
-      Throw VSTLError(ex, "IsValidAccount", g_modName)
+      Throw LANVOVEXError(ex, "IsValidAccount", g_modName)
     End Try
   End Function
 
@@ -221,7 +221,7 @@ Public Class bFDODActivation
       End With
       businessBankCreditLine = Nothing
     Catch ex As Exception
-      Throw VSTLError(ex, "isValidBankCrLine", g_modName)
+      Throw LANVOVEXError(ex, "isValidBankCrLine", g_modName)
     End Try
   End Function
 
@@ -240,7 +240,7 @@ Public Class bFDODActivation
       End With
       objCust = Nothing
     Catch ex As Exception
-      Throw VSTLError(ex, "IsValidCustomer", g_modName)
+      Throw LANVOVEXError(ex, "IsValidCustomer", g_modName)
     End Try
   End Function
 
@@ -288,7 +288,7 @@ Public Class bFDODActivation
         ApplicableIntRate = mvarInterestRate
       ElseIf InterestTypeInd = 2 Then
         ' With a zero total amount the Decimal division throws, and the error is rethrown
-        ' through VSTLError.
+        ' through LANVOVEXError.
         ApplicableIntRate = (crTotalWeightedRate * 100) / crTotalAmount
       ElseIf InterestTypeInd = 1 Then
         ApplicableIntRate = crApplicableRate + FDODDiffIntRate
@@ -317,7 +317,7 @@ Public Class bFDODActivation
       End If
 
     Catch ex As Exception
-      Throw VSTLError(ex, "IsValidCustomer", g_modName)
+      Throw LANVOVEXError(ex, "IsValidCustomer", g_modName)
     End Try
   End Function
 #End Region
@@ -405,7 +405,7 @@ Public Class bFDODActivation
       Exit Function
 
     Catch ex As Exception
-      Throw VSTLError(ex, "CreateFDODActivation", g_modName)
+      Throw LANVOVEXError(ex, "CreateFDODActivation", g_modName)
     End Try
   End Function
 
@@ -620,7 +620,7 @@ Public Class bFDODActivation
       Next
 
     Catch ex As Exception
-      Throw VSTLError(ex, "InsertNewLimitEntry", g_modName)
+      Throw LANVOVEXError(ex, "InsertNewLimitEntry", g_modName)
     End Try
   End Function
 
@@ -668,7 +668,7 @@ Public Class bFDODActivation
         .InsertUpdateRecord(DataUpdateEnum.NewDataMode)
       End With
     Catch ex As Exception
-      Throw VSTLError(ex, "UpdateLienAccount", g_modName)
+      Throw LANVOVEXError(ex, "UpdateLienAccount", g_modName)
     End Try
   End Function
 
@@ -698,7 +698,7 @@ Public Class bFDODActivation
       ratebr = Nothing
 
     Catch ex As Exception
-      Throw VSTLError(ex, "FillAcTypeIntParam", g_modName)
+      Throw LANVOVEXError(ex, "FillAcTypeIntParam", g_modName)
     End Try
   End Function
 
@@ -719,7 +719,7 @@ Public Class bFDODActivation
       End With
       objBankCreditLine = Nothing
     Catch ex As Exception
-      Throw VSTLError(ex, "UpdateBankCreditLine", g_modName)
+      Throw LANVOVEXError(ex, "UpdateBankCreditLine", g_modName)
     End Try
   End Function
 
@@ -745,7 +745,7 @@ Public Class bFDODActivation
         rsDepTmp = Nothing
       End With
     Catch ex As Exception
-      Throw VSTLError(ex, "UpdateDepositRecord", g_modName)
+      Throw LANVOVEXError(ex, "UpdateDepositRecord", g_modName)
     End Try
   End Function
 
@@ -777,7 +777,7 @@ Public Class bFDODActivation
       End If
 
     Catch ex As Exception
-      Throw VSTLError(ex, "GetTotalAvailAmtFromCustCrLine", g_modName)
+      Throw LANVOVEXError(ex, "GetTotalAvailAmtFromCustCrLine", g_modName)
     End Try
   End Function
 
@@ -811,7 +811,7 @@ Public Class bFDODActivation
         objBusIntRateMaster.InsertUpdateRecord(DataUpdateEnum.NewDataMode)
       End If
     Catch ex As Exception
-      Throw VSTLError(ex, "UpdateIntRateMaster", g_modName)
+      Throw LANVOVEXError(ex, "UpdateIntRateMaster", g_modName)
     End Try
   End Function
 #End Region
@@ -834,7 +834,7 @@ Public Class bFDODActivation
       Next
       Return rsAuth
     Catch ex As Exception
-      Throw VSTLError(ex, "GetListForAuthorisation", g_modName)
+      Throw LANVOVEXError(ex, "GetListForAuthorisation", g_modName)
     End Try
   End Function
 
@@ -969,7 +969,7 @@ Public Class bFDODActivation
       rsTmp = Nothing
 
     Catch ex As Exception
-      Throw VSTLError(ex, "PassReject", g_modName)
+      Throw LANVOVEXError(ex, "PassReject", g_modName)
     End Try
   End Function
 
@@ -982,7 +982,7 @@ Public Class bFDODActivation
       End If
       objDepDtl = Nothing
     Catch ex As Exception
-      Throw VSTLError(ex, "GetDepositMaturityDate", g_modName)
+      Throw LANVOVEXError(ex, "GetDepositMaturityDate", g_modName)
     End Try
   End Function
 #End Region
@@ -1114,7 +1114,7 @@ Public Class bFDODActivation
         UpdateMultipleInterestRate = True
       End With
     Catch ex As Exception
-      Throw VSTLError(ex, "UpdateMultipleInterestRate", g_modName)
+      Throw LANVOVEXError(ex, "UpdateMultipleInterestRate", g_modName)
     End Try
   End Function
 
@@ -1180,7 +1180,7 @@ Public Class bFDODActivation
       End If
 
     Catch ex As Exception
-      Throw VSTLError(ex, "SetMultiIntRateSlabs", g_modName)
+      Throw LANVOVEXError(ex, "SetMultiIntRateSlabs", g_modName)
     End Try
   End Sub
 
@@ -1233,7 +1233,7 @@ Public Class bFDODActivation
 
       ChangeInterestRate = True
     Catch ex As Exception
-      Throw VSTLError(ex, "ChangeInterestRate", g_modName)
+      Throw LANVOVEXError(ex, "ChangeInterestRate", g_modName)
     End Try
   End Function
   ''' <summary>
@@ -1251,7 +1251,7 @@ Public Class bFDODActivation
       objBankPara = Nothing
 
     Catch ex As Exception
-      Throw VSTLError(ex, "IsCustCrLineCheckingReq", g_modName)
+      Throw LANVOVEXError(ex, "IsCustCrLineCheckingReq", g_modName)
     End Try
   End Function
   Public Function GetRecordByDepositAccount(ByVal mAcno As Double, ByVal mDepositNumber As Integer) As DataTable
@@ -1259,14 +1259,14 @@ Public Class bFDODActivation
       Dim obj As New dFDODActivationTable
       Return obj.GetRecordByDepositAccount(mAcno, mDepositNumber)
     Catch ex As Exception
-      Throw VSTLError(ex, "GetRecordByDepositAccount", g_modName)
+      Throw LANVOVEXError(ex, "GetRecordByDepositAccount", g_modName)
     End Try
   End Function
   Public Function MarkSetComplete()
     Try
 
     Catch ex As Exception
-      Throw VSTLError(ex, "GetTotalAvailAmtFromCustCrLine", g_modName)
+      Throw LANVOVEXError(ex, "GetTotalAvailAmtFromCustCrLine", g_modName)
     End Try
   End Function
 #Region "Properties ..."

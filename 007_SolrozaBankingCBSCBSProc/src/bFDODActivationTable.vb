@@ -6,7 +6,7 @@ Partial Public Class bFDODActivationTable
     ''' <summary>
     ''' Holds one overdraft-against-deposit activation record, keyed by batch and serial number.
     ''' Every property is a plain copy of one column of the first row in rsMain. Every data-access
-    ''' failure is rethrown through VSTLError with the method name and this module name.
+    ''' failure is rethrown through LANVOVEXError with the method name and this module name.
     ''' </summary>
     Private Const g_modName = "Solroza.Banking.CBS.CBSProc.bFDODActivationTable"
     Private mvarBatchID As Integer
@@ -311,7 +311,7 @@ Partial Public Class bFDODActivationTable
                 LimitEffectiveDate = GetDateFromDB(.Rows(0).Item("LimitEffectiveDate"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -354,7 +354,7 @@ Partial Public Class bFDODActivationTable
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -378,7 +378,7 @@ Partial Public Class bFDODActivationTable
 
             dataObj = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             dataObj = Nothing
         End Try
@@ -420,7 +420,7 @@ Partial Public Class bFDODActivationTable
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             dataObj = Nothing
         End Try
@@ -436,7 +436,7 @@ Partial Public Class bFDODActivationTable
             dataObj = New dFDODActivationTable
             GetNextBatchNo = dataObj.GetNextBatchNo()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextBatchNo", g_modName)
+            Throw LANVOVEXError(ex, "GetNextBatchNo", g_modName)
         Finally
             dataObj = Nothing
         End Try
@@ -454,7 +454,7 @@ Partial Public Class bFDODActivationTable
             dataObj = New dFDODActivationTable
             GetRecordForAuthorisation = dataObj.GetRecordForAuthorisation(lgBatchId, intSerialNo, mWorkingDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             dataObj = Nothing
         End Try

@@ -16,7 +16,7 @@ Public Class bFDPnlIntWaive
 	Inherits BusinessCommon
 
 	''' <summary>
-	''' Module name passed to VSTLError so errors show which class they came from.
+	''' Module name passed to LANVOVEXError so errors show which class they came from.
 	''' </summary>
 	Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bFDPnlIntWaive"
 
@@ -166,7 +166,7 @@ Public Class bFDPnlIntWaive
 			Exit Sub
 
 		Catch myError As Exception
-			Throw VSTLError(myError, "FillProperties", g_modName)
+			Throw LANVOVEXError(myError, "FillProperties", g_modName)
 
 		End Try
 
@@ -198,7 +198,7 @@ Public Class bFDPnlIntWaive
 
 
 		Catch myError As Exception
-			Throw VSTLError(myError, "FillRs", g_modName)
+			Throw LANVOVEXError(myError, "FillRs", g_modName)
 
 		End Try
 
@@ -236,7 +236,7 @@ Public Class bFDPnlIntWaive
 			End If
             rsCommon = Nothing
 		Catch myError As Exception
-			Throw VSTLError(myError, "GetRecord", g_modName)
+			Throw LANVOVEXError(myError, "GetRecord", g_modName)
 		End Try
 	End Function
 
@@ -254,7 +254,7 @@ Public Class bFDPnlIntWaive
 			End If
             rsCommon = Nothing
 		Catch myError As Exception
-			Throw VSTLError(myError, "GetRecordByAuto", g_modName)
+			Throw LANVOVEXError(myError, "GetRecordByAuto", g_modName)
 
 		End Try
 
@@ -308,7 +308,7 @@ Public Class bFDPnlIntWaive
             End If
 
         Catch myError As Exception
-            Throw VSTLError(myError, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(myError, "InsertUpdateRecord", g_modName)
 
         End Try
 
@@ -331,7 +331,7 @@ Public Class bFDPnlIntWaive
             GetList = rsCommon.GetList()
 
 		Catch myError As Exception
-			Throw VSTLError(myError, "GetList", g_modName)
+			Throw LANVOVEXError(myError, "GetList", g_modName)
 
 		End Try
 	End Function
@@ -371,7 +371,7 @@ Public Class bFDPnlIntWaive
             End If
 
         Catch myError As Exception
-            Throw VSTLError(myError, "PassReject", g_modName)
+            Throw LANVOVEXError(myError, "PassReject", g_modName)
 
         End Try
 
@@ -386,7 +386,7 @@ Public Class bFDPnlIntWaive
             GetUnAuthorisedList = rsCommon.GetUnAuthorisedList()
 
 		Catch myError As Exception
-			Throw VSTLError(myError, "GetUnAuthorisedList", g_modName)
+			Throw LANVOVEXError(myError, "GetUnAuthorisedList", g_modName)
 
 		End Try
 	End Function
@@ -450,7 +450,7 @@ Public Class bFDPnlIntWaive
 
             rsDeposit = Nothing
 		Catch myError As Exception
-			Throw VSTLError(myError, "IsValid", g_modName)
+			Throw LANVOVEXError(myError, "IsValid", g_modName)
        
 		End Try
 

@@ -203,7 +203,7 @@ Public Class bFDProvision
         Catch Exp As System.Exception
             ' An exception from any account ends the whole run. Rows already inserted for earlier
             ' branches are not undone here.
-            Throw VSTLError(Exp, "CalculateInt", g_modName)
+            Throw LANVOVEXError(Exp, "CalculateInt", g_modName)
         End Try
 
     End Function
@@ -305,7 +305,7 @@ Public Class bFDProvision
 
             Return Nothing
         Catch Exp As System.Exception
-            Throw VSTLError(Exp, "CalcProvForAc", g_modName)
+            Throw LANVOVEXError(Exp, "CalcProvForAc", g_modName)
         End Try
 
     End Function
@@ -367,7 +367,7 @@ Public Class bFDProvision
             End If
 
         Catch Exp As System.Exception
-            Throw VSTLError(Exp, "UpdateDepositMst", g_modName)
+            Throw LANVOVEXError(Exp, "UpdateDepositMst", g_modName)
         End Try
 
     End Function
@@ -388,7 +388,7 @@ Public Class bFDProvision
             End If
 
         Catch Exp As System.Exception
-            Throw VSTLError(Exp, "GetLastIntProvApplyDate", g_modName)
+            Throw LANVOVEXError(Exp, "GetLastIntProvApplyDate", g_modName)
         End Try
 
     End Function
@@ -417,7 +417,7 @@ Public Class bFDProvision
             Next
             Return tTotalInt
         Catch Exp As System.Exception
-            Throw VSTLError(Exp, "GetTotalIntAppliedInAcNo", g_modName)
+            Throw LANVOVEXError(Exp, "GetTotalIntAppliedInAcNo", g_modName)
         End Try
     End Function
 
@@ -574,7 +574,7 @@ Public Class bFDProvision
             End If
             Return CDbl(lInstNewBalance)
         Catch Exp As System.Exception
-            Throw VSTLError(Exp, "PeriodInterest", g_modName)
+            Throw LANVOVEXError(Exp, "PeriodInterest", g_modName)
         End Try
 
     End Function
@@ -749,7 +749,7 @@ Public Class bFDProvision
 
             Return Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "ApplyIntForAc", g_modName)
+            Throw LANVOVEXError(ex, "ApplyIntForAc", g_modName)
         End Try
 
     End Function
@@ -768,7 +768,7 @@ Public Class bFDProvision
             objIncomeTax = New bIncomeTax
             Return False
         Catch Exp As System.Exception
-            Throw VSTLError(Exp, "IsTDSApplicable", g_modName)
+            Throw LANVOVEXError(Exp, "IsTDSApplicable", g_modName)
         End Try
 
     End Function
@@ -839,7 +839,7 @@ Public Class bFDProvision
             End With
             Return Nothing
         Catch Exp As System.Exception
-            Throw VSTLError(Exp, "PostProvEntry", g_modName)
+            Throw LANVOVEXError(Exp, "PostProvEntry", g_modName)
         End Try
 
     End Function
@@ -903,7 +903,7 @@ Public Class bFDProvision
                 End With
             End If
         Catch Exp As System.Exception
-            Throw VSTLError(Exp, "PostAcEntries", g_modName)
+            Throw LANVOVEXError(Exp, "PostAcEntries", g_modName)
         End Try
 
     End Function
@@ -977,7 +977,7 @@ Public Class bFDProvision
             End If
 
         Catch Exp As System.Exception
-            Throw VSTLError(Exp, "PostBankAggEntries", g_modName)
+            Throw LANVOVEXError(Exp, "PostBankAggEntries", g_modName)
         End Try
 
     End Function

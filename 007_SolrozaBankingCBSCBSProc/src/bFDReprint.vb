@@ -293,7 +293,7 @@ Public Class bFDReprint
             TransactionCode = IIf(IsDBNull(lrsMain.Rows(0).Item("TransactionCode")), 0, lrsMain.Rows(0).Item("TransactionCode"))
             lrsMain = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, conRoutine, g_modName)
+            Throw LANVOVEXError(ex, conRoutine, g_modName)
         End Try
     End Sub
 
@@ -335,7 +335,7 @@ Public Class bFDReprint
 
             lrsMain = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, conRoutine, g_modName)
+            Throw LANVOVEXError(ex, conRoutine, g_modName)
         End Try
     End Sub
 
@@ -372,7 +372,7 @@ Public Class bFDReprint
             rsTemp = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, conSubName, g_modName)
+            Throw LANVOVEXError(ex, conSubName, g_modName)
         End Try
     End Function
 
@@ -404,7 +404,7 @@ Public Class bFDReprint
             rsTemp = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, conSubName, g_modName)
+            Throw LANVOVEXError(ex, conSubName, g_modName)
         End Try
     End Function
 
@@ -452,7 +452,7 @@ Public Class bFDReprint
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, conSubName, g_modName)
+            Throw LANVOVEXError(ex, conSubName, g_modName)
         End Try
     End Function
 
@@ -466,7 +466,7 @@ Public Class bFDReprint
             GetUnAuthorisedList = rsTemp.GetUnAuthorisedList(pAcNo, pBranchCode, pSpr)
         Catch ex As Exception
             Const conSubName As String = "GetUnAuthorisedList"
-            Throw VSTLError(ex, conSubName, g_modName)
+            Throw LANVOVEXError(ex, conSubName, g_modName)
         End Try
     End Function
 
@@ -479,7 +479,7 @@ Public Class bFDReprint
             GetListToPrint = rsTemp.GetListToPrint(pAcNo)
         Catch ex As Exception
             Const conSubName As String = "GetListToPrint"
-            Throw VSTLError(ex, conSubName, g_modName)
+            Throw LANVOVEXError(ex, conSubName, g_modName)
         End Try
     End Function
     Public Function GetListByOptionForPrint(
@@ -494,7 +494,7 @@ Public Class bFDReprint
 
         Catch ex As Exception
             Const conSubName As String = "GetListByOptionForPrint"
-            Throw VSTLError(ex, conSubName, g_modName)
+            Throw LANVOVEXError(ex, conSubName, g_modName)
         End Try
     End Function
 
@@ -539,7 +539,7 @@ Public Class bFDReprint
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, conSubName, g_modName)
+            Throw LANVOVEXError(ex, conSubName, g_modName)
         End Try
     End Function
 
@@ -612,7 +612,7 @@ Public Class bFDReprint
                 IsValid = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, conSubName, g_modName)
+            Throw LANVOVEXError(ex, conSubName, g_modName)
         Finally
             objFDReprint = Nothing
             lFDReprint = Nothing
@@ -649,7 +649,7 @@ Public Class bFDReprint
             ' record this instance holds. Acno must be set for the branch lookup.
             RecordChanges(ldt)
             ' CDate throws for Nothing, DBNull or text that is not a date. The error reaches the
-            ' caller through VSTLError.
+            ' caller through LANVOVEXError.
             ldt.Rows(0).Item("PrintDate") = CDate(pPrintDate)
             ldt.Rows(0).Item("NewReceiptNo") = pNewReceiptNo
             ldt.Rows(0).Item("PrintFromNode") = pPrintNode
@@ -660,7 +660,7 @@ Public Class bFDReprint
 
             Return rsTemp.InsertUpdateRecord(ldt)
         Catch ex As Exception
-            Throw VSTLError(ex, conSubName, g_modName)
+            Throw LANVOVEXError(ex, conSubName, g_modName)
         End Try
     End Function
 #Region " Receipt Printing Functions "
@@ -673,7 +673,7 @@ Public Class bFDReprint
             GetReceiptPrinting = rsTemp.GetReceiptPrinting(pAcNo)
         Catch ex As Exception
             Const conSubName As String = "GetReceiptPrinting"
-            Throw VSTLError(ex, conSubName, g_modName)
+            Throw LANVOVEXError(ex, conSubName, g_modName)
         End Try
     End Function
 #End Region
@@ -919,7 +919,7 @@ Public Class bFDReprint
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, conSubName, g_modName)
+            Throw LANVOVEXError(ex, conSubName, g_modName)
         Finally
             objChg = Nothing
             pNum = Nothing

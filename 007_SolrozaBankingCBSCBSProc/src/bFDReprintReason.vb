@@ -91,7 +91,7 @@ Partial Public Class bFDReprintReason
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -110,7 +110,7 @@ Partial Public Class bFDReprintReason
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -134,7 +134,7 @@ Partial Public Class bFDReprintReason
             lFDR = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
 
     End Function
@@ -162,7 +162,7 @@ Partial Public Class bFDReprintReason
             lFDR = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -202,7 +202,7 @@ Partial Public Class bFDReprintReason
             Exit Function
 err_Renamed:
         Catch ex As Exception
-            Throw VSTLError(ex, "PassReject", g_modName)
+            Throw LANVOVEXError(ex, "PassReject", g_modName)
         End Try
 
     End Function
@@ -215,7 +215,7 @@ err_Renamed:
             lFDR = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedList", g_modName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedList", g_modName)
         End Try
     End Function
 
@@ -228,7 +228,7 @@ err_Renamed:
             lFDR = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         End Try
     End Function
 End Class

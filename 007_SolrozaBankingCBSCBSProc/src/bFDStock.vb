@@ -171,7 +171,7 @@ Public Class bFDStock
                 SchemeCode = IIf(IsDBNull(.Rows(0).Item("SchemeCode")), 0, .Rows(0).Item("SchemeCode"))
             End With
         Catch exc As Exception
-            Throw VSTLError(exc, "FillProperties", g_modName)
+            Throw LANVOVEXError(exc, "FillProperties", g_modName)
         End Try
 
     End Sub
@@ -203,7 +203,7 @@ Public Class bFDStock
                 .Rows(0).Item("SchemeCode") = SchemeCode
             End With
         Catch exc As Exception
-            Throw VSTLError(exc, "FillProperties", g_modName)
+            Throw LANVOVEXError(exc, "FillProperties", g_modName)
         End Try
 
     End Sub
@@ -226,7 +226,7 @@ Public Class bFDStock
                 Return True
             End If
         Catch exc As Exception
-            Throw VSTLError(exc, "GetRecord", g_modName)
+            Throw LANVOVEXError(exc, "GetRecord", g_modName)
         Finally
             ldata = Nothing
         End Try
@@ -268,7 +268,7 @@ Public Class bFDStock
             Return ErrCode
 
         Catch exc As Exception
-            Throw VSTLError(exc, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(exc, "InsertUpdateRecord", g_modName)
         Finally
             ldata = Nothing
         End Try
@@ -353,7 +353,7 @@ Public Class bFDStock
             ' Returns whatever IsValid has gathered.
             Exit Function
         Catch exc As Exception
-            Throw VSTLError(exc, "IsValid", g_modName)
+            Throw LANVOVEXError(exc, "IsValid", g_modName)
         Finally
             ldata = Nothing
         End Try
@@ -368,7 +368,7 @@ Public Class bFDStock
             ldata = New dFDStock
             Return ldata.GetListForAuthorisation(pBranchCode, pSpr)
         Catch exc As Exception
-            Throw VSTLError(exc, "GetListForAuthorisation", g_modName)
+            Throw LANVOVEXError(exc, "GetListForAuthorisation", g_modName)
         Finally
             ldata = Nothing
         End Try
@@ -386,7 +386,7 @@ Public Class bFDStock
                 Return True
             End If
         Catch exc As Exception
-            Throw VSTLError(exc, "GetRecordBySeries_No", g_modName)
+            Throw LANVOVEXError(exc, "GetRecordBySeries_No", g_modName)
         Finally
             ldata = Nothing
         End Try
@@ -415,7 +415,7 @@ Public Class bFDStock
                 Return Nothing
             End If
         Catch exc As Exception
-            Throw VSTLError(exc, "GetValidSeriesList", g_modName)
+            Throw LANVOVEXError(exc, "GetValidSeriesList", g_modName)
         Finally
             ' The return value is already taken before Finally runs, so clearing the local here
             ' does not affect what the caller gets.
@@ -440,7 +440,7 @@ Public Class bFDStock
 
             Return blnRtnVal
         Catch exc As Exception
-            Throw VSTLError(exc, "CheckFDSTock", g_modName)
+            Throw LANVOVEXError(exc, "CheckFDSTock", g_modName)
         Finally
             ldata = Nothing
         End Try
@@ -468,7 +468,7 @@ Public Class bFDStock
                 Return Me.InsertUpdateRecord(EnumClass.DataUpdateEnum.dEDIT)
             End If
         Catch exc As Exception
-            Throw VSTLError(exc, "PassReject", g_modName)
+            Throw LANVOVEXError(exc, "PassReject", g_modName)
         End Try
 
     End Function

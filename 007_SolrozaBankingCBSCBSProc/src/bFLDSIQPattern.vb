@@ -299,7 +299,7 @@ Public Class bFlDSIQPattern
             rstmp = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
 
     End Sub
@@ -344,7 +344,7 @@ Public Class bFlDSIQPattern
             rstmp = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
 
     End Sub
@@ -371,7 +371,7 @@ Public Class bFlDSIQPattern
             objSave = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
 
     End Function
@@ -442,7 +442,7 @@ Public Class bFlDSIQPattern
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -491,7 +491,7 @@ Public Class bFlDSIQPattern
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateRateChange", g_modName)
+            Throw LANVOVEXError(ex, "UpdateRateChange", g_modName)
         End Try
 
     End Function
@@ -517,7 +517,7 @@ Public Class bFlDSIQPattern
             objSave = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForRateChange", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordForRateChange", g_modName)
         End Try
 
     End Function
@@ -539,7 +539,7 @@ Public Class bFlDSIQPattern
             End If
             Return Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         End Try
 
     End Function
@@ -558,7 +558,7 @@ Public Class bFlDSIQPattern
             End If
             Return Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         End Try
 
     End Function
@@ -568,7 +568,7 @@ Public Class bFlDSIQPattern
             Dim objBank As New dFLDSIQRatePattern
             Return objBank.GetListForAuthorisation(pBranchCode, pSpr)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthorisation", g_modName)
+            Throw LANVOVEXError(ex, "GetListForAuthorisation", g_modName)
         End Try
     End Function
 
@@ -616,7 +616,7 @@ Public Class bFlDSIQPattern
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "PassReject", g_modName)
+            Throw LANVOVEXError(ex, "PassReject", g_modName)
         End Try
 
     End Function
@@ -631,7 +631,7 @@ Public Class bFlDSIQPattern
             Return objBank.GetValidPatternList(CDate(vrWorkingDate), pFLDSIQBaseType)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetValidPatternList", g_modName)
+            Throw LANVOVEXError(ex, "GetValidPatternList", g_modName)
         End Try
 
     End Function
@@ -649,7 +649,7 @@ Public Class bFlDSIQPattern
             objBank = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidFLDSIQType", g_modName)
+            Throw LANVOVEXError(ex, "IsValidFLDSIQType", g_modName)
         End Try
 
     End Function
@@ -666,7 +666,7 @@ Public Class bFlDSIQPattern
             objSave = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDescForPatternNo", g_modName)
+            Throw LANVOVEXError(ex, "GetDescForPatternNo", g_modName)
         End Try
 
     End Function
@@ -692,7 +692,7 @@ Public Class bFlDSIQPattern
             objSave = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAllRecordForPatternNo", g_modName)
+            Throw LANVOVEXError(ex, "GetAllRecordForPatternNo", g_modName)
         End Try
 
     End Function
@@ -709,7 +709,7 @@ Public Class bFlDSIQPattern
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "CheckDuplicate", g_modName)
+            Throw LANVOVEXError(ex, "CheckDuplicate", g_modName)
         Finally
 
             objData = Nothing
@@ -899,7 +899,7 @@ Public Class bFlDSIQPattern
             rstmp = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", g_modName)
+            Throw LANVOVEXError(ex, "RecordChanges", g_modName)
         Finally
             ' Released even on error, so the next call creates a fresh history object. The batch
             ' id is kept.

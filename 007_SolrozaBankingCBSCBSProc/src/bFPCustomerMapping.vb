@@ -181,7 +181,7 @@ Public Class bFPCustomerMapping
             mvarAuthorisationNode = IIf(IsDBNull(objRow("AuthorisationNode")), 0, objRow("AuthorisationNode"))
             mvarSrNo = IIf(IsDBNull(objRow("SrNo")), 0, objRow("SrNo"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -210,7 +210,7 @@ Public Class bFPCustomerMapping
             objRow("AuthorisationNode") = IIf(mvarAuthorisationNode = 0, DBNull.Value, mvarAuthorisationNode)
             objRow("SrNo") = mvarSrNo
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -230,7 +230,7 @@ Public Class bFPCustomerMapping
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -262,7 +262,7 @@ Public Class bFPCustomerMapping
             blnGoodFlag = objData.InsertUpdateRecord(rsMain)
             InsertUpdateRecord = blnGoodFlag
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -273,7 +273,7 @@ Public Class bFPCustomerMapping
             Dim objData As New dFPCustomerMapping
             GetRecordByFPDataAuto = objData.GetRecordByFPDataAuto(FPDataAuto)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByFPDataAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByFPDataAuto", gModuleName)
         End Try
     End Function
 
@@ -282,7 +282,7 @@ Public Class bFPCustomerMapping
             Dim objData As New dFPCustomerMapping
             GetNextAutoId = objData.GetNextAutoId()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextAutoId", gModuleName)
+            Throw LANVOVEXError(ex, "GetNextAutoId", gModuleName)
         End Try
     End Function
 

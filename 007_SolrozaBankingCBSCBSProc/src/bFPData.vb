@@ -238,7 +238,7 @@ Public Class bFPData
             mvarStatus = IIf(IsDBNull(rsTemp("Status")), 0, rsTemp("Status"))
             mvarDeviceType = IIf(IsDBNull(rsTemp("DeviceType")), 0, rsTemp("DeviceType"))
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "FillProperties", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -276,7 +276,7 @@ Public Class bFPData
 
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "FillRs", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
 
     End Sub
@@ -297,7 +297,7 @@ Public Class bFPData
                 Exit Function
             End If
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetRecord", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             objFP = Nothing
         End Try
@@ -328,7 +328,7 @@ Public Class bFPData
 
             Exit Function
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             objclsMain = Nothing
         End Try
@@ -339,7 +339,7 @@ Public Class bFPData
             Dim objBatchData As New CBSData.dFPData()
             GetNextBatchId = objBatchData.GetNextBatchId()
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetNextBatchId", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetNextBatchId", gModuleName)
         End Try
     End Function
 
@@ -348,7 +348,7 @@ Public Class bFPData
             Dim objFpData As New CBSData.dFPData()
             Return objFpData.GetListForCustomer(pCustNo)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetListForCustomer", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetListForCustomer", gModuleName)
         End Try
     End Function
 
@@ -357,7 +357,7 @@ Public Class bFPData
             Dim objFpData As New CBSData.dFPData()
             Return objFpData.GetListByBatchId(pBatchId)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetListByBatchId", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetListByBatchId", gModuleName)
         End Try
     End Function
 
@@ -441,7 +441,7 @@ Public Class bFPData
             End If
             Exit Function
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "PassRejectRecord", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "PassRejectRecord", gModuleName)
         Finally
             ' The batch rows are cleared and disposed on every exit path, including the early Exit
             ' Function returns above.
@@ -464,7 +464,7 @@ Public Class bFPData
             objFpData = New CBSData.dFPData
             Return objFpData.IsCustomerFPUnAuthorised(pCustNo, pUnAuthoBatchNo)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "IsCustomerFPUnAuthorised", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "IsCustomerFPUnAuthorised", gModuleName)
         End Try
     End Function
 

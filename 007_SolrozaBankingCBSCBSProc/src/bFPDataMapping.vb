@@ -122,7 +122,7 @@ Public Class bFPDataMapping
                 mvarStatus = IIf(IsDBNull(.Item("Status")), 0, .Item("Status"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
 
     End Sub
@@ -149,7 +149,7 @@ Public Class bFPDataMapping
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
 
     End Sub
@@ -177,7 +177,7 @@ Public Class bFPDataMapping
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             objData = Nothing
 
@@ -218,7 +218,7 @@ Public Class bFPDataMapping
             InsertUpdateRecord = bFlag
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             objData = Nothing
 
@@ -241,7 +241,7 @@ Public Class bFPDataMapping
             Return objData.GetRecordByFPDataAuto(FPDataAuto)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByFPDataAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByFPDataAuto", gModuleName)
         End Try
 
     End Function
@@ -254,7 +254,7 @@ Public Class bFPDataMapping
             ' The data layer takes the batch id as a string here.
             Return objData.GetRecordByFPDataBatchId(CStr(FPDataBatchId))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByFPDataBatchId", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByFPDataBatchId", gModuleName)
         End Try
 
     End Function
@@ -267,7 +267,7 @@ Public Class bFPDataMapping
             Return objData.GetListForCustomer(pCustNo)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForCustomer", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForCustomer", gModuleName)
         End Try
 
     End Function

@@ -139,7 +139,7 @@ Partial Public Class bFDInterest
                 objDepMst = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateDepositMst", g_modName)
+            Throw LANVOVEXError(ex, "UpdateDepositMst", g_modName)
         End Try
     End Function
     Private Sub FillLoanInfoCommon(ByVal bytGenerateRecPayvch As Byte, ByRef pobjAccounts As bAccounts, ByVal pAmount As Decimal, ByVal pWorkingDate As Date, Optional ByVal mLoanRepayWithBreakup As Short = 0)
@@ -164,7 +164,7 @@ Partial Public Class bFDInterest
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, cModuleName, g_modName)
+            Throw LANVOVEXError(ex, cModuleName, g_modName)
         End Try
     End Sub
     Private Sub FillLoanInfo(ByRef pobjAccounts As bAccounts, ByVal pAmount As Decimal)
@@ -305,7 +305,7 @@ Partial Public Class bFDInterest
             bLoanDetails = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillLoanInfo", g_modName)
+            Throw LANVOVEXError(ex, "FillLoanInfo", g_modName)
         End Try
 
     End Sub
@@ -342,7 +342,7 @@ Partial Public Class bFDInterest
             vsPrincipal3 = mTAmt
 
         Catch ex As Exception
-            Throw VSTLError(ex, cModuleName, g_modName)
+            Throw LANVOVEXError(ex, cModuleName, g_modName)
         End Try
 
     End Sub
@@ -513,7 +513,7 @@ Partial Public Class bFDInterest
             Return False
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillLoanRepaymentForBRISAREL", g_modName)
+            Throw LANVOVEXError(ex, "FillLoanRepaymentForBRISAREL", g_modName)
 
         Finally
 
@@ -577,7 +577,7 @@ Partial Public Class bFDInterest
                 End If
 
             Catch ex As Exception
-                Throw VSTLError(ex, "IsPELAcRegular", g_modName)
+                Throw LANVOVEXError(ex, "IsPELAcRegular", g_modName)
             End Try
         Finally
             olndtl = Nothing
@@ -636,7 +636,7 @@ Partial Public Class bFDInterest
 
 
             Catch ex As Exception
-                Throw VSTLError(ex, "IsJPSAcRegular", "frmDaySeal")
+                Throw LANVOVEXError(ex, "IsJPSAcRegular", "frmDaySeal")
             End Try
         Finally
             olndtl = Nothing

@@ -166,7 +166,7 @@ Partial Public Class bFieldOffWorkDetail
                 AcNo = IIf(IsDBNull(.Rows(0)("AcNo")), 0, .Rows(0)("AcNo")) 'numeric(13)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
 
     End Sub
@@ -200,7 +200,7 @@ Partial Public Class bFieldOffWorkDetail
                 .Rows(0)("AcNo") = AcNo 'numeric(13)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
 
     End Sub
@@ -221,7 +221,7 @@ Partial Public Class bFieldOffWorkDetail
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -248,7 +248,7 @@ Partial Public Class bFieldOffWorkDetail
             objData = Nothing
             Return b
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 
         End Try
     End Function

@@ -41,7 +41,7 @@ Public Class bFileMaster
                 Descr = IIf(IsDBNull(.Rows(0).Item("Descr")), "", .Rows(0).Item("Descr"))
             End With
         Catch exc As Exception
-            Throw VSTLError(exc, "FillProperties", g_modName)
+            Throw LANVOVEXError(exc, "FillProperties", g_modName)
         End Try
 
     End Sub
@@ -57,7 +57,7 @@ Public Class bFileMaster
                 .Rows(0).Item("Descr") = IIf(Descr = "", DBNull.Value, Descr)
             End With
         Catch exc As Exception
-            Throw VSTLError(exc, "FillRs", g_modName)
+            Throw LANVOVEXError(exc, "FillRs", g_modName)
         End Try
 
     End Sub
@@ -76,7 +76,7 @@ Public Class bFileMaster
                 Return True
             End If
         Catch exc As Exception
-            Throw VSTLError(exc, "GetRecord", g_modName)
+            Throw LANVOVEXError(exc, "GetRecord", g_modName)
         End Try
 
     End Function
@@ -108,7 +108,7 @@ Public Class bFileMaster
             Return lErrCode
 
         Catch exc As Exception
-            Throw VSTLError(exc, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(exc, "InsertUpdateRecord", g_modName)
         End Try
 
     End Function

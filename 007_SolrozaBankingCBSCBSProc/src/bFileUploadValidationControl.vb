@@ -2,7 +2,7 @@ Imports Solroza.Banking.CBS.CBSData
 Imports Solroza.Banking.CBS.Enums
 ''' <summary>
 ''' Each method creates a fresh data object, passes its arguments through unchanged and wraps any
-''' failure with VSTLError. The Boolean result comes straight from the data layer.
+''' failure with LANVOVEXError. The Boolean result comes straight from the data layer.
 ''' </summary>
 Public Class bFileUploadValidationControl
     Inherits BusinessCommon
@@ -18,7 +18,7 @@ Public Class bFileUploadValidationControl
             ldata = New dFileUploadValidationControl
             Return ldata.ValidateUploadFile(pProcessType, pPostedFile, pPassingLevel, pUserId, pIpAddress, pAppServerName, pResutCode, pRefNo, pFileName, pViewerPath)
         Catch exc As Exception
-            Throw VSTLError(exc, "GetRecord", gModuleName)
+            Throw LANVOVEXError(exc, "GetRecord", gModuleName)
         Finally
             ldata = Nothing
         End Try
@@ -30,7 +30,7 @@ Public Class bFileUploadValidationControl
             ldata = New dFileUploadValidationControl
             Return ldata.SetExtensionParameter(pProcessType, pExtension, pSize)
         Catch exc As Exception
-            Throw VSTLError(exc, "SetExtensionParameter", gModuleName)
+            Throw LANVOVEXError(exc, "SetExtensionParameter", gModuleName)
         Finally
             ldata = Nothing
         End Try
@@ -45,7 +45,7 @@ Public Class bFileUploadValidationControl
             ldata = New dFileUploadValidationControl
             Return ldata.SetFileUploadParameter(pProcessType, pExtensionChecking, pSizeChecking, pDuplicateChecking, pFileAccessChecking, pVirusChecking, pArchivePath)
         Catch exc As Exception
-            Throw VSTLError(exc, "SetFileUploadParameter", gModuleName)
+            Throw LANVOVEXError(exc, "SetFileUploadParameter", gModuleName)
         Finally
             ldata = Nothing
         End Try
@@ -60,7 +60,7 @@ Public Class bFileUploadValidationControl
             ldata = New dFileUploadValidationControl
             Return ldata.GetExtensionParameter(pProcessType, pExtension, pSize)
         Catch exc As Exception
-            Throw VSTLError(exc, "GetExtensionParameter", gModuleName)
+            Throw LANVOVEXError(exc, "GetExtensionParameter", gModuleName)
         Finally
             ldata = Nothing
         End Try
@@ -74,7 +74,7 @@ Public Class bFileUploadValidationControl
             ldata = New dFileUploadValidationControl
             Return ldata.GettFileUploadParameter(pProcessType, pExtensionChecking, pSizeChecking, pDuplicateChecking, pFileAccessChecking, pVirusChecking, pArchivePath)
         Catch exc As Exception
-            Throw VSTLError(exc, "GettFileUploadParameter", gModuleName)
+            Throw LANVOVEXError(exc, "GettFileUploadParameter", gModuleName)
         Finally
             ldata = Nothing
         End Try

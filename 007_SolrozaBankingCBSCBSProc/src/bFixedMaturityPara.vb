@@ -268,7 +268,7 @@ Public Class bFixedMaturityPara
             pData = New Solroza.Banking.CBS.CBSData.dFixedMaturityPara()
             Return pData.GetAccountTypeCodeDescr(CurrencyCode, Condition)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAccountTypeCodeDescr", gModuleName)
+            Throw LANVOVEXError(ex, "GetAccountTypeCodeDescr", gModuleName)
         Finally
             pData = Nothing
         End Try
@@ -281,7 +281,7 @@ Public Class bFixedMaturityPara
             pData = New Solroza.Banking.CBS.CBSData.dFixedMaturityPara()
             Return pData.GetAccountTypeName(Code)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAccountTypeCodeDescr", gModuleName)
+            Throw LANVOVEXError(ex, "GetAccountTypeCodeDescr", gModuleName)
         Finally
             pData = Nothing
         End Try
@@ -307,7 +307,7 @@ Public Class bFixedMaturityPara
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             dData = Nothing
         End Try
@@ -349,7 +349,7 @@ Public Class bFixedMaturityPara
             rsMain = Nothing
             pFuncs = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -381,7 +381,7 @@ Public Class bFixedMaturityPara
             dr("StaffSrCtznDays") = IIf(StaffSrCtznDays = "", 0, StaffSrCtznDays)
             dr("Status") = IIf(Status = "", 0, Status)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
 
         End Try
     End Sub
@@ -444,7 +444,7 @@ Public Class bFixedMaturityPara
             Return lReturn
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             dData = Nothing
         End Try
@@ -456,7 +456,7 @@ Public Class bFixedMaturityPara
             pData = New Solroza.Banking.CBS.CBSData.dFixedMaturityPara()
             Return pData.GetTermDepoSchme(Code)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAccountTypeCodeDescr", gModuleName)
+            Throw LANVOVEXError(ex, "GetAccountTypeCodeDescr", gModuleName)
         Finally
             pData = Nothing
         End Try
@@ -548,7 +548,7 @@ Public Class bFixedMaturityPara
 
             dbRows = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
     End Sub
 End Class

@@ -216,7 +216,7 @@ Public Class bFlexiActivate
                 TdDeactivateDate = IIf(IsNothing(.Rows(0).Item("TdDeactivateDate")), Nothing, .Rows(0).Item("TdDeactivateDate"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -253,7 +253,7 @@ Public Class bFlexiActivate
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -274,7 +274,7 @@ Public Class bFlexiActivate
             GetRecord = True
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
 
             objData = Nothing
@@ -296,7 +296,7 @@ Public Class bFlexiActivate
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateAcForTDLink", g_modName)
+            Throw LANVOVEXError(ex, "UpdateAcForTDLink", g_modName)
         Finally
 
             objAccounts = Nothing
@@ -364,7 +364,7 @@ Public Class bFlexiActivate
             End With
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "AddRecordToTDLink", g_modName)
+            Throw LANVOVEXError(ex, "AddRecordToTDLink", g_modName)
         Finally
             objTDLink = Nothing
             objAcType = Nothing
@@ -399,7 +399,7 @@ Public Class bFlexiActivate
             dtAcTran = objAcTran.GetRecordForFlexi(objAcType.AutoTransferFromSBToFD, objAccounts.CurrencyCode)
 
             ' Only the first row is read. An empty result throws, the error is rethrown through
-            ' VSTLError, and no number is generated.
+            ' LANVOVEXError, and no number is generated.
             lAtAGlance = dtAcTran.Rows(0).Item("Code")
 
             objAccounts = Nothing
@@ -440,7 +440,7 @@ Public Class bFlexiActivate
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "AddRecordInDepAccounts", g_modName)
+            Throw LANVOVEXError(ex, "AddRecordInDepAccounts", g_modName)
         Finally
 
             objAcTypeBr = Nothing
@@ -482,7 +482,7 @@ Public Class bFlexiActivate
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdate", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdate", g_modName)
         End Try
     End Function
 
@@ -494,7 +494,7 @@ Public Class bFlexiActivate
             Return objTDLink.GetUnAuthorisedList(pBranchCode, pSpr, flexiActive)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedList", g_modName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedList", g_modName)
         Finally
             objTDLink = Nothing
 
@@ -561,7 +561,7 @@ Public Class bFlexiActivate
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "PassReject", g_modName)
+            Throw LANVOVEXError(ex, "PassReject", g_modName)
         Finally
             objTDLink = Nothing
         End Try
@@ -584,7 +584,7 @@ Public Class bFlexiActivate
             ' Returns Nothing, not an empty table, when the account is not found.
             Return Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFDAcListForAc", g_modName)
+            Throw LANVOVEXError(ex, "GetFDAcListForAc", g_modName)
         Finally
             objAcc = Nothing
             objFlexiActivate = Nothing
@@ -609,7 +609,7 @@ Public Class bFlexiActivate
             Return False
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsAcNoAlreadyActive", g_modName)
+            Throw LANVOVEXError(ex, "IsAcNoAlreadyActive", g_modName)
         Finally
             objTDLink = Nothing
 
@@ -633,7 +633,7 @@ Public Class bFlexiActivate
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
         Finally
             objAcType = Nothing
         End Try
@@ -727,7 +727,7 @@ Public Class bFlexiActivate
                 ReverseToMainAcNo = True
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "ReverseToMainAcNo", g_modName)
+            Throw LANVOVEXError(ex, "ReverseToMainAcNo", g_modName)
         Finally
             dsFD = Nothing
             objDaily = Nothing

@@ -854,7 +854,7 @@ Public Class bForwardBooking
                 mvarUtilBillNo = IIf(IsDBNull(.Rows(0).Item("UtilBillNo")), "", (.Rows(0).Item("UtilBillNo")))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -932,7 +932,7 @@ Public Class bForwardBooking
                 .Rows(0).Item("UtilBillNo") = IIf(UtilBillNo = "", DBNull.Value, UtilBillNo)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 #End Region
@@ -946,7 +946,7 @@ Public Class bForwardBooking
             blnPass = False
             blnReject = False
         Catch ex As Exception
-            Throw VSTLError(ex, "Class_Initialize_Renamed", g_modName)
+            Throw LANVOVEXError(ex, "Class_Initialize_Renamed", g_modName)
         End Try
     End Sub
 
@@ -1000,7 +1000,7 @@ Public Class bForwardBooking
             End If
             ObjDataModel = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -1069,14 +1069,14 @@ Public Class bForwardBooking
                         End If
                     Else
                         ' A failed insert raises an error, which the Catch below wraps through
-                        ' VSTLError. Callers therefore see an exception rather than False.
+                        ' LANVOVEXError. Callers therefore see an exception rather than False.
                         Err.Raise(-2147220503, g_modName, "Data Update Failed")
                     End If
                 End If
             End If
             ObjDataModel = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -1124,7 +1124,7 @@ Public Class bForwardBooking
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
         End Try
     End Function
 
@@ -1375,7 +1375,7 @@ Public Class bForwardBooking
             objClgBrnch = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "isValidGeneral", g_modName)
+            Throw LANVOVEXError(ex, "isValidGeneral", g_modName)
         End Try
     End Function
 
@@ -1413,7 +1413,7 @@ Public Class bForwardBooking
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidMultipleCredit", g_modName)
+            Throw LANVOVEXError(ex, "IsValidMultipleCredit", g_modName)
         End Try
     End Function
 
@@ -1544,7 +1544,7 @@ Public Class bForwardBooking
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidAccount", g_modName)
+            Throw LANVOVEXError(ex, "IsValidAccount", g_modName)
         End Try
     End Function
 
@@ -1581,7 +1581,7 @@ Public Class bForwardBooking
                 Next i
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "AddMultipleCrTrns", g_modName)
+            Throw LANVOVEXError(ex, "AddMultipleCrTrns", g_modName)
         End Try
     End Function
     Public Function InsertUpdateForMultipleCheques(ByRef UpdateMode As DataUpdateEnum) As Boolean
@@ -1604,7 +1604,7 @@ Public Class bForwardBooking
             ' instance needs a new collection assigned first.
             ObjMultipleChq = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateForMultipleCheques", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateForMultipleCheques", g_modName)
         End Try
     End Function
 
@@ -1665,7 +1665,7 @@ Public Class bForwardBooking
             bln = True
             PassTrnGlobally = bln
         Catch ex As Exception
-            Throw VSTLError(ex, "PassTrnGlobally", g_modName)
+            Throw LANVOVEXError(ex, "PassTrnGlobally", g_modName)
         End Try
     End Function
 
@@ -1707,7 +1707,7 @@ Public Class bForwardBooking
             blnReject = False
             blnSamePassingUsr = False
         Catch ex As Exception
-            Throw VSTLError(ex, "PassTrn", g_modName)
+            Throw LANVOVEXError(ex, "PassTrn", g_modName)
         End Try
     End Function
 
@@ -1738,7 +1738,7 @@ Public Class bForwardBooking
             blnReject = False
             RejectTrn = False
         Catch ex As Exception
-            Throw VSTLError(ex, "RejectTrn", g_modName)
+            Throw LANVOVEXError(ex, "RejectTrn", g_modName)
         End Try
     End Function
 
@@ -1770,7 +1770,7 @@ Public Class bForwardBooking
             oDataModel = Nothing
             GetListToMergeIntoBookingClg = rsTrnList
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToMergeIntoBookingClg", g_modName)
+            Throw LANVOVEXError(ex, "GetListToMergeIntoBookingClg", g_modName)
         End Try
     End Function
     Private Function MergeIntoBookingClg(ByVal lgAutoNo As Integer, ByVal vrTrnDate As Object, ByVal lgBranchId As Integer) As Boolean
@@ -1827,7 +1827,7 @@ Public Class bForwardBooking
                 IsToMergeTrn = False
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "MergeIntoBookingClg", g_modName)
+            Throw LANVOVEXError(ex, "MergeIntoBookingClg", g_modName)
         End Try
     End Function
 
@@ -1862,7 +1862,7 @@ Public Class bForwardBooking
                 Next
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsOverMergingIntoBooking", g_modName)
+            Throw LANVOVEXError(ex, "IsOverMergingIntoBooking", g_modName)
         End Try
     End Function
 #End Region
@@ -1895,7 +1895,7 @@ Public Class bForwardBooking
             End If
             Return OutAmt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTransAmtConverToAcCurrency", g_modName)
+            Throw LANVOVEXError(ex, "GetTransAmtConverToAcCurrency", g_modName)
         Finally
             ClsCurr = Nothing
         End Try

@@ -253,7 +253,7 @@ Public Class bForwardIntChq
             End With
 
         Catch excp As Exception
-            Throw VSTLError(excp, "FillProperties", g_modName)
+            Throw LANVOVEXError(excp, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -281,7 +281,7 @@ Public Class bForwardIntChq
                 .Rows(0)("Status") = IIf(Status = 0, System.DBNull.Value, Status)
             End With
         Catch excp As Exception
-            Throw VSTLError(excp, "FillRs", g_modName)
+            Throw LANVOVEXError(excp, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -308,7 +308,7 @@ Public Class bForwardIntChq
             End If
 
         Catch excp As Exception
-            Throw VSTLError(excp, "GetRecord", g_modName)
+            Throw LANVOVEXError(excp, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -337,7 +337,7 @@ Public Class bForwardIntChq
 
             InsertUpdateRecord = lRetBool
         Catch excp As Exception
-            Throw VSTLError(excp, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(excp, "InsertUpdateRecord", g_modName)
         End Try
 
     End Function
@@ -351,7 +351,7 @@ Public Class bForwardIntChq
             GetListForAcNoDate = d.GetListForAcNoDate(pAcNo, pDepositNo, pFwdSinceDate)
 
         Catch excp As Exception
-            Throw VSTLError(excp, "GetListForAcNoDate", g_modName)
+            Throw LANVOVEXError(excp, "GetListForAcNoDate", g_modName)
         End Try
     End Function
 
@@ -401,7 +401,7 @@ Public Class bForwardIntChq
             ' Reflects only the last scheme update. It is False when no scheme was processed.
             Return lBool
         Catch excp As Exception
-            Throw VSTLError(excp, "CreateFwdChq", g_modName)
+            Throw LANVOVEXError(excp, "CreateFwdChq", g_modName)
         End Try
   End Function
 
@@ -596,7 +596,7 @@ L1:
                 Return False
             End If
         Catch excp As Exception
-            Throw VSTLError(excp, "CreateCheques", g_modName)
+            Throw LANVOVEXError(excp, "CreateCheques", g_modName)
         End Try
   End Function
 
@@ -726,7 +726,7 @@ L1:
             End If
             Maturity = CDbl(Rate)
         Catch excp As Exception
-            Throw VSTLError(excp, "Maturity", g_modName)
+            Throw LANVOVEXError(excp, "Maturity", g_modName)
         End Try
     End Function
 
@@ -757,7 +757,7 @@ L1:
                 End If
             End If
         Catch excep As Exception
-            Throw VSTLError(excep, "PassRejectTrn", g_modName)
+            Throw LANVOVEXError(excep, "PassRejectTrn", g_modName)
         End Try
     End Function
 
@@ -779,7 +779,7 @@ L1:
             End If
             Return pTmpDt
         Catch excep As Exception
-            Throw VSTLError(excep, "GetUnAuthorisedList", g_modName)
+            Throw LANVOVEXError(excep, "GetUnAuthorisedList", g_modName)
         End Try
     End Function
 
@@ -801,7 +801,7 @@ L1:
 
             Return Nothing
         Catch excep As Exception
-            Throw VSTLError(excep, "GetUnAuthorisedList", g_modName)
+            Throw LANVOVEXError(excep, "GetUnAuthorisedList", g_modName)
         End Try
     End Function
 
@@ -822,7 +822,7 @@ L1:
 
             Return Nothing
         Catch excep As Exception
-            Throw VSTLError(excep, "GetUnAuthoListForAcNoDepNo", g_modName)
+            Throw LANVOVEXError(excep, "GetUnAuthoListForAcNoDepNo", g_modName)
         End Try
     End Function
 
@@ -844,7 +844,7 @@ L1:
             Return Nothing
 
         Catch excep As Exception
-            Throw VSTLError(excep, "GetUnPrintedListForFwdChq", g_modName)
+            Throw LANVOVEXError(excep, "GetUnPrintedListForFwdChq", g_modName)
         End Try
     End Function
 
@@ -876,7 +876,7 @@ L1:
             End If
 
         Catch excep As Exception
-            Throw VSTLError(excep, "MarakAsPrintedCheque", g_modName)
+            Throw LANVOVEXError(excep, "MarakAsPrintedCheque", g_modName)
         End Try
     End Function
 
@@ -896,7 +896,7 @@ L1:
             End If
             dA = Nothing
         Catch excep As Exception
-            Throw VSTLError(excep, "UpdateActypeFwChq", g_modName)
+            Throw LANVOVEXError(excep, "UpdateActypeFwChq", g_modName)
         End Try
     End Function
 #End Region

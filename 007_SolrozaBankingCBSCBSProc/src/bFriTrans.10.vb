@@ -22,7 +22,7 @@ Partial Public Class bFriTrans
             Return objDB.GetFxSalesRate(pBrancCode, pCurrencyCode, pCurrencyAmount, pTrnDate, pCurrencyRate)
 
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetFxSalesRate", g_modName))
+            Throw (LANVOVEXError(ex, "GetFxSalesRate", g_modName))
         End Try
     End Function
     Public Sub CalculateInterbranchTrnChg(ByVal intStActype As Integer, ByVal intEndActype As Integer, ByVal intStBranchcode As Integer, ByVal intEndBranchcode As Integer, ByVal dtworkingDate As Date, ByVal intUserId As Integer, ByVal intTerminalId As Integer)
@@ -54,13 +54,13 @@ Partial Public Class bFriTrans
                 .fCalculateChargesForPeriod(0, True, Nothing, Nothing)
             End With
         Catch ex As Exception
-            Throw (VSTLError(ex, "CalculateInterbranchTrnChg", g_modName))
+            Throw (LANVOVEXError(ex, "CalculateInterbranchTrnChg", g_modName))
         End Try
     End Sub
     ''' <summary>
     ''' This posts each offline demand-draft balance as a pair: the branch account against the
     ''' CodeHO account. It returns True once every row has been processed. Any failure is rethrown
-    ''' through VSTLError, and postings already made for earlier rows stay in place.
+    ''' through LANVOVEXError, and postings already made for earlier rows stay in place.
     ''' </summary>
     Public Function DDOFFLINETRFTOHO(ByVal CodeHO As Double) As Boolean
         Const METHOD_NAME As String = "DDOFFLINETRFTOHO"
@@ -147,7 +147,7 @@ Partial Public Class bFriTrans
             objFriTrans = Nothing
             Return True
         Catch ex As Exception
-            Throw (VSTLError(ex, METHOD_NAME, g_modName))
+            Throw (LANVOVEXError(ex, METHOD_NAME, g_modName))
         End Try
 
     End Function
@@ -258,7 +258,7 @@ Public Class bFriTransMaster
         Catch ex As Exception
             GetRecord = False
             objDB = Nothing
-            Throw (VSTLError(ex, "GetRecord", gModuleName))
+            Throw (LANVOVEXError(ex, "GetRecord", gModuleName))
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef UpdateMode As Enums.EnumClass.DataUpdateEnum) As Boolean
@@ -305,7 +305,7 @@ Public Class bFriTransMaster
         Catch ex As Exception
             InsertUpdateRecord = False
             objDB = Nothing
-            Throw (VSTLError(ex, "InsertUpdateRecord", gModuleName))
+            Throw (LANVOVEXError(ex, "InsertUpdateRecord", gModuleName))
         End Try
     End Function
     Public Function DeleteRecord(ByVal AutoNo As Integer) As Boolean
@@ -325,7 +325,7 @@ Public Class bFriTransMaster
             objDB = Nothing
         Catch ex As Exception
             DeleteRecord = False
-            Throw (VSTLError(ex, "DeleteRecord", gModuleName))
+            Throw (LANVOVEXError(ex, "DeleteRecord", gModuleName))
         End Try
     End Function
     Public Function GetList() As DataTable
@@ -338,7 +338,7 @@ Public Class bFriTransMaster
         Catch ex As Exception
             objDB = Nothing
             GetList = Nothing
-            Throw (VSTLError(ex, "GetList", gModuleName))
+            Throw (LANVOVEXError(ex, "GetList", gModuleName))
         End Try
     End Function
     Public Function GetNextSrNo() As Integer
@@ -350,7 +350,7 @@ Public Class bFriTransMaster
         Catch ex As Exception
             GetNextSrNo = -1
             objDB = Nothing
-            Throw (VSTLError(ex, "GetNextAutoNo", gModuleName))
+            Throw (LANVOVEXError(ex, "GetNextAutoNo", gModuleName))
         End Try
     End Function
     Private Sub RecordChanges()
@@ -391,7 +391,7 @@ Public Class bFriTransMaster
             End With
 
         Catch ex As Exception
-            Throw (VSTLError(ex, "RecordChanges", gModuleName))
+            Throw (LANVOVEXError(ex, "RecordChanges", gModuleName))
         End Try
     End Sub
 

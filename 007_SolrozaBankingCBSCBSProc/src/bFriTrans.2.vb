@@ -84,14 +84,14 @@ Partial Public Class bFriTrans : Inherits BusinessCommon
 
             Next
 
-            ' References are released only on success. An exception is wrapped by VSTLError and
+            ' References are released only on success. An exception is wrapped by LANVOVEXError and
             ' rethrown, so the caller receives either True or an exception.
             rsMain = Nothing
             objDaily = Nothing
             objFriTrans = Nothing
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "AnyAccountTransfer", g_modName)
+            Throw LANVOVEXError(ex, "AnyAccountTransfer", g_modName)
         End Try
     End Function
 
@@ -161,7 +161,7 @@ Partial Public Class bFriTrans : Inherits BusinessCommon
             objDaily = Nothing
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "LoanOverDueBalanceTransfer", g_modName)
+            Throw LANVOVEXError(ex, "LoanOverDueBalanceTransfer", g_modName)
         End Try
     End Function
 
@@ -219,7 +219,7 @@ Partial Public Class bFriTrans : Inherits BusinessCommon
 
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "FDAccountDr", g_modName)
+            Throw LANVOVEXError(ex, "FDAccountDr", g_modName)
         End Try
     End Function
 
@@ -285,7 +285,7 @@ Partial Public Class bFriTrans : Inherits BusinessCommon
 
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "MtTtPayable", g_modName)
+            Throw LANVOVEXError(ex, "MtTtPayable", g_modName)
         End Try
     End Function
 
@@ -431,7 +431,7 @@ Partial Public Class bFriTrans : Inherits BusinessCommon
             objFriTrans = Nothing
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "OccContra", g_modName)
+            Throw LANVOVEXError(ex, "OccContra", g_modName)
         End Try
     End Function
 
@@ -544,7 +544,7 @@ Partial Public Class bFriTrans : Inherits BusinessCommon
             objFriTrans = Nothing
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "ObcContra", g_modName)
+            Throw LANVOVEXError(ex, "ObcContra", g_modName)
         End Try
     End Function
 
@@ -627,7 +627,7 @@ Partial Public Class bFriTrans : Inherits BusinessCommon
             objFriTrans = Nothing
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "IccContra", g_modName)
+            Throw LANVOVEXError(ex, "IccContra", g_modName)
         End Try
     End Function
 End Class

@@ -111,7 +111,7 @@ Partial Public Class bFriTrans
             IbcContra = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IccContra", g_modName)
+            Throw LANVOVEXError(ex, "IccContra", g_modName)
         End Try
     End Function
 
@@ -291,7 +291,7 @@ Partial Public Class bFriTrans
             End With
             SaviFixFD2SBReversal = True
         Catch ex As Exception
-            Throw VSTLError(ex, "SaviFixFD2SBReversal", g_modName)
+            Throw LANVOVEXError(ex, "SaviFixFD2SBReversal", g_modName)
         Finally
             rsMain = Nothing
             rsFDDetails = Nothing
@@ -483,7 +483,7 @@ WriteRow:
             objFriTrans = Nothing
             CreateLoanOverDueTable = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "CreateLoanOverDueTable", g_modName)
+            Throw LANVOVEXError(ex, "CreateLoanOverDueTable", g_modName)
         End Try
     End Function
     '*****************************************************************
@@ -552,7 +552,7 @@ WriteRow:
             ArbitrationContra = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ArbitrationContra", g_modName)
+            Throw LANVOVEXError(ex, "ArbitrationContra", g_modName)
         End Try
     End Function
 

@@ -310,7 +310,7 @@ NextRec:
 			
 			TodInterestAtCredit = True
 		Catch ex As Exception
-			Throw VSTLError(ex, "TodInterestAtCredit", g_modName)
+			Throw LANVOVEXError(ex, "TodInterestAtCredit", g_modName)
 		End Try
 	End Function
 	
@@ -469,7 +469,7 @@ GetNextRecord:
 			MinBalanceCharges = True
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "MinBalanceCharges", g_modName)
+			Throw LANVOVEXError(ex, "MinBalanceCharges", g_modName)
 		End Try
 ' Reached only through the early exits. The return value is never set on this path, so it stays
 ' False.
@@ -720,7 +720,7 @@ NextRec:
 			
 			BackDatedInterest = True
 		Catch ex As Exception
-			Throw VSTLError(ex, "BackDatedInterest", g_modName)
+			Throw LANVOVEXError(ex, "BackDatedInterest", g_modName)
 		End Try
 	End Function
 End Class

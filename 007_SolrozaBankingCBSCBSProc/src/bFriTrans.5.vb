@@ -109,7 +109,7 @@ NextData:
 			dtNewDate.UpdatePendingCharges()
 			PendingChargesAtCredit = True
 		Catch ex As Exception
-			Throw VSTLError(ex, "PendingChargesAtCredit")
+			Throw LANVOVEXError(ex, "PendingChargesAtCredit")
 		Finally
 			objBankParameters = Nothing
 		End Try
@@ -137,7 +137,7 @@ NextData:
 			RemiterName = ""
 			SUBTRCODE = ""
 		Catch ex As Exception
-			Throw VSTLError(ex, "TrnFieldINI")
+			Throw LANVOVEXError(ex, "TrnFieldINI")
 		End Try
 
 	End Sub
@@ -233,7 +233,7 @@ NextData:
 			Next
 			Return Flag
 		Catch ex As Exception
-			Throw VSTLError(ex, "GenerateIBITEntries", g_modName)
+			Throw LANVOVEXError(ex, "GenerateIBITEntries", g_modName)
 		Finally
 			rsPointer = Nothing
 			dtIBIT = Nothing
@@ -343,7 +343,7 @@ NextData:
 		Catch ex As Exception
 			dtSquareOff = Nothing
 			rsPointer = Nothing
-			Throw VSTLError(ex, "GenerateCancelPointerSQROFFEntries", g_modName)
+			Throw LANVOVEXError(ex, "GenerateCancelPointerSQROFFEntries", g_modName)
 		Finally
 			rsPointer = Nothing
 			dtSquareOff = Nothing

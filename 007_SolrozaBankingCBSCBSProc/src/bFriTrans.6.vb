@@ -7,7 +7,7 @@ Imports Solroza.Banking.CBS.Enums.EnumPayOrderBankers
 
 
 Partial Public Class bFriTrans
-    Inherits CBSProc.BusinessCommon
+    Inherits Solroza.Banking.CBS.CBSProc.BusinessCommon
 
 
     ''' <summary>

@@ -141,7 +141,7 @@ Partial Public Class bFriTrans
 
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateBullionStocksVoucher", g_modName)
+            Throw LANVOVEXError(ex, "GenerateBullionStocksVoucher", g_modName)
 
         Finally
             objBullionStocks = Nothing
@@ -211,7 +211,7 @@ Partial Public Class bFriTrans
 
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateServiceTaxVouchers", "BusinessCommon")
+            Throw LANVOVEXError(ex, "GenerateServiceTaxVouchers", "BusinessCommon")
 
         End Try
     End Function
@@ -264,7 +264,7 @@ Partial Public Class bFriTrans
             objSTaxApplyLog = Nothing
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "ApplyServiceTaxLog", g_modName)
+            Throw LANVOVEXError(ex, "ApplyServiceTaxLog", g_modName)
         End Try
     End Function
 
@@ -348,7 +348,7 @@ Partial Public Class bFriTrans
             rsScroll = Nothing
             GenerateServiceTaxVouchersNew = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateServiceTaxVouchersNew", g_modName)
+            Throw LANVOVEXError(ex, "GenerateServiceTaxVouchersNew", g_modName)
         End Try
     End Function
 
@@ -416,7 +416,7 @@ Partial Public Class bFriTrans
 
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "CreateStaxApplyLogForDirectGLVoucher", g_modName)
+            Throw LANVOVEXError(ex, "CreateStaxApplyLogForDirectGLVoucher", g_modName)
 
         End Try
     End Function
@@ -493,7 +493,7 @@ Partial Public Class bFriTrans
 
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateChargesPLVoucherToPLAc", g_modName)
+            Throw LANVOVEXError(ex, "GenerateChargesPLVoucherToPLAc", g_modName)
 
         End Try
     End Function

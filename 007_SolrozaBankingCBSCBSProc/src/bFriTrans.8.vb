@@ -90,11 +90,11 @@ Partial Public Class bFriTrans
                     Next
                 Next
             End If
-            ' Failures surface only as exceptions wrapped by VSTLError, never as False.
+            ' Failures surface only as exceptions wrapped by LANVOVEXError, never as False.
             resp = True
             Return resp
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateInterBranchTransactionInHOAtDayEnd", g_modName)
+            Throw LANVOVEXError(ex, "GenerateInterBranchTransactionInHOAtDayEnd", g_modName)
         Finally
             FriTrans = Nothing
         End Try
@@ -111,7 +111,7 @@ Partial Public Class bFriTrans
             resp = FriTrans.GetPurcahseSalesQueue(pWorkingDate, objErrorMessage)
             Return resp
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPurcahseSalesQueue", g_modName)
+            Throw LANVOVEXError(ex, "GetPurcahseSalesQueue", g_modName)
         Finally
             FriTrans = Nothing
         End Try
@@ -128,7 +128,7 @@ Partial Public Class bFriTrans
             resp = FriTrans.GetRealisedGainLoss(pWorkingDate, objErrorMessage)
             Return resp
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRealisedGainLoss", g_modName)
+            Throw LANVOVEXError(ex, "GetRealisedGainLoss", g_modName)
         Finally
             FriTrans = Nothing
         End Try
@@ -214,7 +214,7 @@ Partial Public Class bFriTrans
             SaveFriTransErrorLog("Complete UnRealized Gain Loss Voucher")
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateUnRealizedForexVouchers", g_modName)
+            Throw LANVOVEXError(ex, "GenerateUnRealizedForexVouchers", g_modName)
         Finally
             FriTrans = Nothing
             ' Early exits can happen before these objects are created, so each is disposed only if
@@ -359,7 +359,7 @@ Partial Public Class bFriTrans
 
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateRealizedForexVouchers", g_modName)
+            Throw LANVOVEXError(ex, "GenerateRealizedForexVouchers", g_modName)
         Finally
             FriTrans = Nothing
             If Not BranchMaster Is Nothing Then BranchMaster.Dispose()

@@ -13,7 +13,7 @@ Partial Public Class bFriTrans
             ' The failure is logged before being wrapped and rethrown, so the error log shows it
             ' even if the caller swallows the exception.
             SaveFriTransErrorLog("ValidateGLRevaluationDate Error : " & ex.Message.ToString)
-            Throw VSTLError(ex, "ValidateGLRevaluationDate", g_modName)
+            Throw LANVOVEXError(ex, "ValidateGLRevaluationDate", g_modName)
         Finally
             mdFriTrans = Nothing
         End Try
@@ -29,7 +29,7 @@ Partial Public Class bFriTrans
             Return mdFriTrans.GetRevaluationDate(pPreviousStartDate, pStartDate, pEndDate)
         Catch ex As Exception
             SaveFriTransErrorLog("GetRevaluationDate Error : " & ex.Message.ToString)
-            Throw VSTLError(ex, "GetRevaluationDate", g_modName)
+            Throw LANVOVEXError(ex, "GetRevaluationDate", g_modName)
         Finally
             mdFriTrans = Nothing
         End Try
@@ -143,7 +143,7 @@ Partial Public Class bFriTrans
             Return mdt
         Catch ex As Exception
             SaveFriTransErrorLog("GL Revaluation Voucher Generation Error : " & ex.Message.ToString)
-            Throw VSTLError(ex, "GLRevaluation", g_modName)
+            Throw LANVOVEXError(ex, "GLRevaluation", g_modName)
         Finally
             mdFriTrans = Nothing
             If Not mBranchMaster Is Nothing Then mBranchMaster.Dispose()
@@ -201,7 +201,7 @@ Partial Public Class bFriTrans
                 End With
             Next
         Catch ex As Exception
-            Throw VSTLError(ex, "TransferUnclaimedAc", g_modName)
+            Throw LANVOVEXError(ex, "TransferUnclaimedAc", g_modName)
         Finally
         End Try
     End Function
@@ -275,7 +275,7 @@ NextRecord:
                 End With
             Next
         Catch ex As Exception
-            Throw VSTLError(ex, "BaddebtProvision", g_modName)
+            Throw LANVOVEXError(ex, "BaddebtProvision", g_modName)
         Finally
         End Try
     End Function
@@ -285,7 +285,7 @@ NextRecord:
             mdFriTrans = New dFriTrans
             Return mdFriTrans.GenerateFXRWAFaltFile(FromDate, ToDate, FromCurrency, ToCurrency, FromBranch, ToBranch)
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateFXRWAFaltFile", g_modName)
+            Throw LANVOVEXError(ex, "GenerateFXRWAFaltFile", g_modName)
         Finally
             mdFriTrans = Nothing
         End Try
@@ -425,7 +425,7 @@ NextRecord:
                 End If
             Next
         Catch ex As Exception
-            Throw VSTLError(ex, "TransferFxPLBalanceInLocalCurrency", g_modName)
+            Throw LANVOVEXError(ex, "TransferFxPLBalanceInLocalCurrency", g_modName)
         Finally
             mdCurrency = Nothing
         End Try

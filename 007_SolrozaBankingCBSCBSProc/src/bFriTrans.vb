@@ -93,7 +93,7 @@ Partial Public Class bFriTrans
             DeleteFriTransVouchers = objFriTrans.DeleteFriTransVouchers(WorkingDate)
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteFriTransVouchers", g_modName)
+            Throw LANVOVEXError(ex, "DeleteFriTransVouchers", g_modName)
         Finally
             objFriTrans = Nothing
         End Try
@@ -179,7 +179,7 @@ Partial Public Class bFriTrans
             objFriTrans = Nothing
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "DdIBTA", g_modName)
+            Throw LANVOVEXError(ex, "DdIBTA", g_modName)
         End Try
 
     End Function
@@ -281,7 +281,7 @@ Partial Public Class bFriTrans
             DailyTransaction = True
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "DailyTransaction", g_modName)
+            Throw LANVOVEXError(ex, "DailyTransaction", g_modName)
         End Try
     End Function
 
@@ -425,7 +425,7 @@ Next_n1:
             objFriTrans = Nothing
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "SbCaCcContra", g_modName)
+            Throw LANVOVEXError(ex, "SbCaCcContra", g_modName)
         End Try
 
     End Function
@@ -512,7 +512,7 @@ Next_n1:
             objFriTrans = Nothing
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "LapsPayOrder", g_modName)
+            Throw LANVOVEXError(ex, "LapsPayOrder", g_modName)
         End Try
 
     End Function
@@ -598,7 +598,7 @@ Next_n1:
             objFriTrans = Nothing
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "DDMTTT2HO", g_modName)
+            Throw LANVOVEXError(ex, "DDMTTT2HO", g_modName)
         End Try
 
     End Function

@@ -5,14 +5,14 @@ Imports Solroza.Banking.CBS.CBSData
 ''' <summary>
 ''' Business wrapper over CBSData.dFriday. Each method creates a fresh dFriday, copies the fields
 ''' that call needs, and calls the data-layer method of the same name. On failure it copies the data
-''' layer's strErr. Exceptions are rethrown through VSTLError, tagged with the procedure name and
+''' layer's strErr. Exceptions are rethrown through LANVOVEXError, tagged with the procedure name and
 ''' g_modName.
 ''' </summary>
 Public Class bFriday
     Inherits BusinessCommon
 
     ''' <summary>
-    ''' Passed to VSTLError to identify this class in wrapped errors. Keep it in step with the
+    ''' Passed to LANVOVEXError to identify this class in wrapped errors. Keep it in step with the
     ''' namespace and class name if either is renamed.
     ''' </summary>
     Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bFriday"
@@ -535,7 +535,7 @@ ERR_Renamed:
             getFdayParameterData = False
 
         Catch ex As Exception
-            Throw VSTLError(ex, PROC_NAME, g_modName)
+            Throw LANVOVEXError(ex, PROC_NAME, g_modName)
         End Try
     End Function
 
@@ -573,7 +573,7 @@ ERR_Renamed:
             End If
             dbFriday = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, PROC_NAME, g_modName)
+            Throw LANVOVEXError(ex, PROC_NAME, g_modName)
         End Try
     End Function
 
@@ -592,7 +592,7 @@ ERR_Renamed:
             getFdayMasterMaxAcNo = dbFriday.getFdayMasterMaxAcNo()
             dbFriday = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, PROC_NAME, g_modName)
+            Throw LANVOVEXError(ex, PROC_NAME, g_modName)
         End Try
     End Function
 
@@ -612,7 +612,7 @@ ERR_Renamed:
             getFdayMasterList = dbFriday.getFdayMasterList(strCond)
             getFdayMasterList = getFdayMasterList
         Catch ex As Exception
-            Throw VSTLError(ex, PROC_NAME, g_modName)
+            Throw LANVOVEXError(ex, PROC_NAME, g_modName)
         End Try
     End Function
 
@@ -638,7 +638,7 @@ ERR_Renamed:
             dbFriday = Nothing
             getFdayMasterCntAcNo = False
         Catch ex As Exception
-            Throw VSTLError(ex, PROC_NAME, g_modName)
+            Throw LANVOVEXError(ex, PROC_NAME, g_modName)
         End Try
     End Function
 
@@ -713,7 +713,7 @@ ERR_Renamed:
 
             dbFriday = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, PROC_NAME, g_modName)
+            Throw LANVOVEXError(ex, PROC_NAME, g_modName)
         End Try
     End Function
 
@@ -748,7 +748,7 @@ ERR_Renamed:
 ERR_Renamed:
 
         Catch ex As Exception
-            Throw VSTLError(ex, PROC_NAME, g_modName)
+            Throw LANVOVEXError(ex, PROC_NAME, g_modName)
         End Try
     End Function
 
@@ -790,7 +790,7 @@ ERR_Renamed:
             dbFriday = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, PROC_NAME, g_modName)
+            Throw LANVOVEXError(ex, PROC_NAME, g_modName)
         End Try
 
     End Function
@@ -806,7 +806,7 @@ ERR_Renamed:
         Try
             dbFriday = New CBSData.dFriday
             ' CDate throws if WorkingDate cannot be converted to a date. That exception is caught
-            ' below and rethrown through VSTLError. The default pDate of #12:00:00 AM# is the Date
+            ' below and rethrown through LANVOVEXError. The default pDate of #12:00:00 AM# is the Date
             ' type's default value and is passed on unchanged.
             If dbFriday.getPrintCashBalances(CDate(WorkingDate), mbranchcode, arrBalances, arrDate, Currencycode, pDate) = False Then
                 ' On this failure path strErr is set to an empty string, not copied from the data
@@ -824,7 +824,7 @@ ERR_Renamed:
 ERR_Renamed:
 
         Catch ex As Exception
-            Throw VSTLError(ex, PROC_NAME, g_modName)
+            Throw LANVOVEXError(ex, PROC_NAME, g_modName)
         End Try
     End Function
 
@@ -844,7 +844,7 @@ ERR_Renamed:
             strError = dbFriday.strErr
             dbFriday = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, PROC_NAME, g_modName)
+            Throw LANVOVEXError(ex, PROC_NAME, g_modName)
         End Try
 
     End Function

@@ -167,7 +167,7 @@ Public Class bFrozenLimit
                 Status = IIf(IsDBNull(.Rows(0)("Status")), 0, .Rows(0)("Status"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillPropertiesr", g_modName)
+            Throw LANVOVEXError(ex, "FillPropertiesr", g_modName)
         End Try
     End Sub
     Private Sub FillRs()
@@ -192,7 +192,7 @@ Public Class bFrozenLimit
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
     ''' <summary>
@@ -219,7 +219,7 @@ Public Class bFrozenLimit
             bAccounts = Nothing
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef UpdateMode As DataUpdateEnum) As Boolean
@@ -256,7 +256,7 @@ Public Class bFrozenLimit
             InsertUpdateRecord = blnSuccess
         Catch ex As Exception
 
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -293,7 +293,7 @@ Public Class bFrozenLimit
             End If
             PassReject = blnSuccess
         Catch ex As Exception
-            Throw VSTLError(ex, "PassReject", g_modName)
+            Throw LANVOVEXError(ex, "PassReject", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -319,7 +319,7 @@ Public Class bFrozenLimit
             dFrozenLimit = Nothing
             GetAvailableListByAcno_LmtNo = rsTemp
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAvailableListByAcno_LmtNo", g_modName)
+            Throw LANVOVEXError(ex, "GetAvailableListByAcno_LmtNo", g_modName)
         End Try
     End Function
     Public Function GetListForCancelEntry(ByVal lgBranchId As Integer) As DataTable
@@ -334,7 +334,7 @@ Public Class bFrozenLimit
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetListForCancelEntry", g_modName)
+            Throw LANVOVEXError(ex, "GetListForCancelEntry", g_modName)
         End Try
 
     End Function
@@ -371,7 +371,7 @@ Public Class bFrozenLimit
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PassRejectForCancel", g_modName)
+            Throw LANVOVEXError(ex, "PassRejectForCancel", g_modName)
         End Try
 
     End Function
@@ -461,7 +461,7 @@ Public Class bFrozenLimit
             End If
         Catch ex As Exception
 
-            Throw VSTLError(ex, "IsValidMain", g_modName)
+            Throw LANVOVEXError(ex, "IsValidMain", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -481,7 +481,7 @@ Public Class bFrozenLimit
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidDetail", g_modName)
+            Throw LANVOVEXError(ex, "IsValidDetail", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -497,7 +497,7 @@ Public Class bFrozenLimit
             End If
             bLimitAccount = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "SecurityNatureDesc", g_modName)
+            Throw LANVOVEXError(ex, "SecurityNatureDesc", g_modName)
         End Try
     End Function
 

@@ -10,7 +10,7 @@ Imports System.Data.SqlClient
 ''' date.
 ''' </summary>
 Public Class bFundsSweeping
-    Inherits Global.Solroza.Banking.CBS.CBSBusiness.BusinessCommon
+    Inherits Global.Solroza.Banking.CBS.CBSProc.BusinessCommon
 
     Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bFundsSweeping"
 
@@ -183,7 +183,7 @@ Public Class bFundsSweeping
                 Authorised = CShort(IIf(IsDBNull(.Rows(0).Item("Authorised")), 0, .Rows(0).Item("Authorised")))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -208,7 +208,7 @@ Public Class bFundsSweeping
                 .Rows(0).Item("Authorised") = Authorised
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -235,7 +235,7 @@ Public Class bFundsSweeping
             objFundsSwp = Nothing
             objAccount = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -257,7 +257,7 @@ Public Class bFundsSweeping
             InsertUpdateRecord = objDeno.InsertUpdateRecord(rsMain)
             objDeno = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -270,13 +270,13 @@ Public Class bFundsSweeping
             mFundsSweeping = Nothing
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         End Try
     End Function
 
     ''' <summary>
     ''' CLng rounds the Double account number to a whole number. CDate throws when vWorkingDate
-    ''' cannot be read as a date, and the error is rethrown through VSTLError.
+    ''' cannot be read as a date, and the error is rethrown through LANVOVEXError.
     ''' </summary>
     Public Function GetValidListForTrf(ByVal dblDestAcno As Double, ByVal vWorkingDate As Object) As DataTable
         Dim objFundSwp As New CBSData.dFundsSweeping
@@ -287,7 +287,7 @@ Public Class bFundsSweeping
             objFundSwp = Nothing
             Return DtResults
         Catch ex As Exception
-            Throw VSTLError(ex, "GetValidListForTrf", g_modName)
+            Throw LANVOVEXError(ex, "GetValidListForTrf", g_modName)
         End Try
     End Function
 
@@ -374,7 +374,7 @@ Public Class bFundsSweeping
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
         End Try
     End Function
 
@@ -406,7 +406,7 @@ Public Class bFundsSweeping
             End If
             objAcnt = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "isValidSAcno", g_modName)
+            Throw LANVOVEXError(ex, "isValidSAcno", g_modName)
         End Try
     End Function
 
@@ -438,7 +438,7 @@ Public Class bFundsSweeping
             End If
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "isValidDAcno", g_modName)
+            Throw LANVOVEXError(ex, "isValidDAcno", g_modName)
         End Try
     End Function
 
@@ -479,7 +479,7 @@ Public Class bFundsSweeping
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "PassReject", g_modName)
+            Throw LANVOVEXError(ex, "PassReject", g_modName)
         End Try
     End Function
 
@@ -490,7 +490,7 @@ Public Class bFundsSweeping
             SweepInstrExists = objFundSwp.SweepInstrExists(dblSourceAcno, dblDestAcno)
             objFundSwp = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "SweepInstrExists", g_modName)
+            Throw LANVOVEXError(ex, "SweepInstrExists", g_modName)
         End Try
     End Function
 

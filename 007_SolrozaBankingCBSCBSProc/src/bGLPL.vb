@@ -409,7 +409,7 @@ Partial Public Class bGLPL
                 RefNo = IIf(IsDBNull(.Rows(0).Item("RefNo")), 0, .Rows(0).Item("RefNo"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -460,7 +460,7 @@ Partial Public Class bGLPL
                 .Rows(0).Item("RefNo") = RefNo
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -484,7 +484,7 @@ Partial Public Class bGLPL
                 mvarShadowDr = 0
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             cGLPL = Nothing
         End Try
@@ -532,7 +532,7 @@ Partial Public Class bGLPL
             End If
             InsertUpdateRecord = bRet
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             cGLPL = Nothing
         End Try
@@ -718,7 +718,7 @@ Partial Public Class bGLPL
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", g_modName)
+            Throw LANVOVEXError(ex, "RecordChanges", g_modName)
         End Try
     End Sub
 
@@ -729,7 +729,7 @@ Partial Public Class bGLPL
             GetList = cGLPL.GetList(glAcNature)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         Finally
             cGLPL = Nothing
         End Try
@@ -742,7 +742,7 @@ Partial Public Class bGLPL
             cGLPL = New dGLPL
             GetAccountNatureList = cGLPL.GetAccountNatureList
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         Finally
             cGLPL = Nothing
         End Try
@@ -795,7 +795,7 @@ Partial Public Class bGLPL
             AddUpdateBranchGLPLEntries = bRet
 
         Catch ex As Exception
-            Throw VSTLError(ex, "AddUpdateBranchGLPLEntries", g_modName)
+            Throw LANVOVEXError(ex, "AddUpdateBranchGLPLEntries", g_modName)
         Finally
             bm = Nothing
             bg = Nothing
@@ -807,7 +807,7 @@ Partial Public Class bGLPL
             Dim cGLPL As New dGLPL
             GetListForCashInTransit = cGLPL.GetListForCashInTransit(pForBranchCode, pCurrencyCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForCashInTransit", g_modName)
+            Throw LANVOVEXError(ex, "GetListForCashInTransit", g_modName)
         End Try
     End Function
     Public Function GetListForCashInTransitForCancel(ByVal pForBranchCode As Long) As DataTable
@@ -815,7 +815,7 @@ Partial Public Class bGLPL
             Dim cGLPL As New dGLPL
             GetListForCashInTransitForCancel = cGLPL.GetListForCashInTransitForCancel(pForBranchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForCashInTransit", g_modName)
+            Throw LANVOVEXError(ex, "GetListForCashInTransit", g_modName)
         End Try
     End Function
 
@@ -838,7 +838,7 @@ Partial Public Class bGLPL
                 GetStatementLedgerPrinting = rsMain
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetStatementListForMultipleAc", g_modName)
+            Throw LANVOVEXError(ex, "GetStatementListForMultipleAc", g_modName)
         End Try
     End Function
     Public Function GetOnlyAccName(ByVal pAccountNumber As Double) As String
@@ -848,7 +848,7 @@ Partial Public Class bGLPL
             bRet = cGLPL.GetOnlyAccName(pAccountNumber)
             GetOnlyAccName = bRet
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOnlyName", g_modName)
+            Throw LANVOVEXError(ex, "GetOnlyName", g_modName)
         Finally
             cGLPL = Nothing
         End Try
@@ -878,7 +878,7 @@ Partial Public Class bGLPL
             cVBM = New dGLPL
             CheckRecord = cVBM.CheckRecord(VaultBaseType, VaultType, CurrencyCode, BranchCode, Code)
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckRecord", g_modName)
+            Throw LANVOVEXError(ex, "CheckRecord", g_modName)
         Finally
             cVBM = Nothing
         End Try
@@ -890,7 +890,7 @@ Partial Public Class bGLPL
             cGLPL = New dGLPL
             GetGLPLRevaluationMappingData = cGLPL.GetGLPLRevaluationMappingData(pBSType, pBSGroup, pBSSubGroup, pFxPolicy)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetGLPLRevaluationMappingData", g_modName)
+            Throw LANVOVEXError(ex, "GetGLPLRevaluationMappingData", g_modName)
         Finally
             cGLPL = Nothing
         End Try
@@ -903,7 +903,7 @@ Partial Public Class bGLPL
             cGLPL = New dGLPL
             SetGLPLRevaluation = cGLPL.SetGLPLRevaluation(pAllow, pNotAllow, pFxPolicy)
         Catch ex As Exception
-            Throw VSTLError(ex, "SetGLPLRevaluation", g_modName)
+            Throw LANVOVEXError(ex, "SetGLPLRevaluation", g_modName)
         Finally
             cGLPL = Nothing
         End Try

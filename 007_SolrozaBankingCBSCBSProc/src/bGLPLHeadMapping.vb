@@ -70,7 +70,7 @@ Public Class bGLPLHeadMapping
             Status = IIf(IsDBNull(dr("Status")), 0, dr("Status"))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 #End Region
@@ -90,7 +90,7 @@ Public Class bGLPLHeadMapping
             dr("Status") = IIf(Status = 0, DBNull.Value, CObj(Status))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 #End Region
@@ -110,7 +110,7 @@ Public Class bGLPLHeadMapping
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -131,7 +131,7 @@ Public Class bGLPLHeadMapping
             bRetValue = objData.InsertUpdateRecord(rsMain)
             If bRetValue Then FillProperties()
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
         Return bRetValue
     End Function
@@ -141,7 +141,7 @@ Public Class bGLPLHeadMapping
         Try
             rsData = objData.GetList()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
         Return rsData
     End Function

@@ -93,7 +93,7 @@ Public Class bGLPLHeadMaster
             GLPL = IIf(IsDBNull(dr("GLPL")), 0, dr("GLPL"))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 #End Region
@@ -117,7 +117,7 @@ Public Class bGLPLHeadMaster
             dr("GLPL") = IIf(GLPL = 0, DBNull.Value, CObj(GLPL))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 #End Region
@@ -136,7 +136,7 @@ Public Class bGLPLHeadMaster
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -156,7 +156,7 @@ Public Class bGLPLHeadMaster
             ' On success the properties are refreshed from the row passed to the data layer.
             If bRetValue Then FillProperties()
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
         Return bRetValue
     End Function
@@ -166,7 +166,7 @@ Public Class bGLPLHeadMaster
         Try
             rsData = objData.GetList()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
         Return rsData
     End Function
@@ -206,7 +206,7 @@ Public Class bGLPLHeadMaster
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         End Try
 
         Return bRetValue

@@ -204,7 +204,7 @@ Partial Public Class bGLPLPassingLevels
                 IBDebitTransfer = IIf(IsDBNull(.Rows(0).Item("IBDebitTransfer")), 0, .Rows(0).Item("IBDebitTransfer"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -232,7 +232,7 @@ Partial Public Class bGLPLPassingLevels
                 .Rows(0).Item("IBDebitTransfer") = IBDebitTransfer
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -251,7 +251,7 @@ Partial Public Class bGLPLPassingLevels
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -316,7 +316,7 @@ Partial Public Class bGLPLPassingLevels
             Return InsertUpdateRecord
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -395,7 +395,7 @@ Partial Public Class bGLPLPassingLevels
                 mCH.AddChanges(CorrectedBranchCode, mRunNo, "GLPLPassingLevels", "IBDebitTransfer", CStr(Val(rsMain.Rows(0)("IBDebitTransfer").ToString)), CurrencyCode & " Old IBDebitTransfer: " & Val(rsMain.Rows(0)("IBDebitTransfer").ToString), IBDebitTransfer, CurrencyCode & " New IBDebitTransfer: " & IBDebitTransfer, Me.AcNo, mCurrencyCode, mWorkingDate, LastCorrectionOpr, LastCorrectionOpr, 1, CorrectedNode, DBNull.Value, AcNo, Code, Nothing, Nothing)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
     End Sub
 

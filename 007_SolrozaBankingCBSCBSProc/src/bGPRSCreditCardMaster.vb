@@ -259,7 +259,7 @@ Public Class bGPRSCreditCardMaster
             End If
         Catch ex As Exception
             ' Errors are rethrown wrapped with the method name and module name.
-            Throw basGen.VSTLError(ex, "GetRecord", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -278,7 +278,7 @@ Public Class bGPRSCreditCardMaster
                 Exit Function
             End If
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetRecordByCardNo", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetRecordByCardNo", gModuleName)
         End Try
     End Function
 
@@ -313,7 +313,7 @@ Public Class bGPRSCreditCardMaster
             lobjGPRSMaster = Nothing
             InsertUpdateRecord = lblnResult
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -327,7 +327,7 @@ Public Class bGPRSCreditCardMaster
             lobjCardNo = New dGPRSCreditCardMaster
             GetCardNoList = lobjCardNo.GetCardNoList(pCustNo)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetCardNoListBy", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetCardNoListBy", gModuleName)
         End Try
     End Function
 

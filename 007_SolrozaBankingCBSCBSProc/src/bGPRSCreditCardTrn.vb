@@ -170,7 +170,7 @@ Public Class bGPRSCreditCardTrn
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -210,7 +210,7 @@ Public Class bGPRSCreditCardTrn
                 Auto = rsMain.Rows(0)("Auto")
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             dtTrn = Nothing
         End Try
@@ -247,7 +247,7 @@ Public Class bGPRSCreditCardTrn
                     End If
             End Select
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         End Try
     End Function
 
@@ -274,7 +274,7 @@ Public Class bGPRSCreditCardTrn
                 Return objMst.InsertUpdateRecord(2)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateCardMasterDetails", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateCardMasterDetails", gModuleName)
         Finally
             ' Cleared even on failure, so the next save loads and validates the master again.
             objMst = Nothing
@@ -289,7 +289,7 @@ Public Class bGPRSCreditCardTrn
             Dim objGPRSTrn As New dGPRSCreditCardTrn
             Return objGPRSTrn.GetLastTenTransactionList(pCardNo, pBilledUnBilled, pCrDr, pNoOfTrn)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLastTenTransactionList", gModuleName)
+            Throw LANVOVEXError(ex, "GetLastTenTransactionList", gModuleName)
         End Try
     End Function
 End Class

@@ -129,7 +129,7 @@ Public Class bGPRSFavourites
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -160,7 +160,7 @@ Public Class bGPRSFavourites
             Code = CInt(rsMain.Rows(0)("Code"))
             dtTrn = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -170,7 +170,7 @@ Public Class bGPRSFavourites
             GetCustomerFavouriteList = dtTrn.GetCustomerFavouriteList(pCustId, pFunction)
             dtTrn = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUserFavouriteList", gModuleName)
+            Throw LANVOVEXError(ex, "GetUserFavouriteList", gModuleName)
         End Try
     End Function
 
@@ -216,7 +216,7 @@ Public Class bGPRSFavourites
                 IsValid = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         End Try
     End Function
 End Class

@@ -8,7 +8,7 @@ Public Class bGeneralLedger
     Inherits BusinessCommon
 
     ''' <summary>
-    ''' VSTLError receives this module name with the method name, so wrapped errors show where they
+    ''' LANVOVEXError receives this module name with the method name, so wrapped errors show where they
     ''' were raised.
     ''' </summary>
     Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bGeneralLedger"
@@ -71,7 +71,7 @@ Public Class bGeneralLedger
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -88,7 +88,7 @@ Public Class bGeneralLedger
                 .Rows(0).Item("Balance") = IIf(Balance = 0, DBNull.Value, Balance)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -109,7 +109,7 @@ Public Class bGeneralLedger
             objDB = Nothing
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -137,7 +137,7 @@ Public Class bGeneralLedger
             End If
             Return blnSuccess
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 

@@ -45,7 +45,7 @@ Public Class bGoldRate
                 Rate_Renamed = IIf(IsDBNull(.Rows(0).Item("Rate")), 0, .Rows(0).Item("Rate"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -57,7 +57,7 @@ Public Class bGoldRate
                 .Rows(0).Item("Rate") = IIf(Rate_Renamed = 0, System.DBNull.Value, Rate_Renamed)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -77,7 +77,7 @@ Public Class bGoldRate
 
             objGoldRate = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -102,7 +102,7 @@ Public Class bGoldRate
 
             InsertUpdateRecord = mblnReturn
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 End Class

@@ -176,7 +176,7 @@ Public Class bGoldSecurity
 
     ''' <summary>
     ''' Copies only the first row of rsMain into the properties. The table must hold at least
-    ''' one row, or the indexer throws and the error is rethrown through VSTLError.
+    ''' one row, or the indexer throws and the error is rethrown through LANVOVEXError.
     ''' </summary>
     Private Sub FillProperties()
         Try
@@ -197,7 +197,7 @@ Public Class bGoldSecurity
                 Status = IIf(IsDBNull(.Rows(0).Item("Status")), 0, .Rows(0).Item("Status"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
 
 
@@ -224,7 +224,7 @@ Public Class bGoldSecurity
                 .Rows(0).Item("Status") = IIf(Status = 0, DBNull.Value, Status)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -245,7 +245,7 @@ Public Class bGoldSecurity
             End If
             objCO = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -267,7 +267,7 @@ Public Class bGoldSecurity
             InsertUpdateRecord = objCO.InsertUpdateRecord(rsMain)
             objCO = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
 
     End Function
@@ -310,7 +310,7 @@ Public Class bGoldSecurity
             objLimit = Nothing
             objAC = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidGoldMain", g_modName)
+            Throw LANVOVEXError(ex, "IsValidGoldMain", g_modName)
         End Try
     End Function
 

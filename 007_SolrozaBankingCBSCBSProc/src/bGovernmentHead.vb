@@ -88,7 +88,7 @@ Public Class bGovernmentHead : Inherits BusinessCommon
             GetHeadValue = dGovernmentHead.GetHeadValue(subhead)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetHeadValue", g_modName)
+            Throw LANVOVEXError(ex, "GetHeadValue", g_modName)
 
         End Try
     End Function
@@ -99,7 +99,7 @@ Public Class bGovernmentHead : Inherits BusinessCommon
             GetHeadName = dGovernmentHead.GetHeadName(subhead)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetHeadName", g_modName)
+            Throw LANVOVEXError(ex, "GetHeadName", g_modName)
 
         End Try
     End Function
@@ -112,7 +112,7 @@ Public Class bGovernmentHead : Inherits BusinessCommon
             udtMain = rsMain
 
             ' Only the first row is read. DBNull becomes 0 or "", and a stored value that cannot
-            ' convert to the property's type throws, which is rethrown through VSTLError.
+            ' convert to the property's type throws, which is rethrown through LANVOVEXError.
             Code = IIf(IsDBNull(udtMain.Rows(0)("Code")) = True, 0, udtMain.Rows(0)("Code"))
             Discription = IIf(IsDBNull(udtMain.Rows(0)("Discription")) = True, "", udtMain.Rows(0)("Discription"))
             DefaultReq = IIf(IsDBNull(udtMain.Rows(0)("DefaultReq")) = True, 0, udtMain.Rows(0)("DefaultReq"))
@@ -125,7 +125,7 @@ Public Class bGovernmentHead : Inherits BusinessCommon
             udtMain = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
 
         End Try
     End Sub
@@ -146,7 +146,7 @@ Public Class bGovernmentHead : Inherits BusinessCommon
             udtMain = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
 
         End Try
     End Sub
@@ -177,7 +177,7 @@ Public Class bGovernmentHead : Inherits BusinessCommon
             dGovernmentHead = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
 
         End Try
     End Function
@@ -236,7 +236,7 @@ Public Class bGovernmentHead : Inherits BusinessCommon
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
     Public Function GetList(ByRef intListOpt As myListOptions) As DataTable
@@ -251,7 +251,7 @@ Public Class bGovernmentHead : Inherits BusinessCommon
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         End Try
     End Function
 
@@ -261,7 +261,7 @@ Public Class bGovernmentHead : Inherits BusinessCommon
         Try
             AutoNo = dGovernmentHead.AutoNo()
         Catch ex As Exception
-            Throw VSTLError(ex, "AutoNo", g_modName)
+            Throw LANVOVEXError(ex, "AutoNo", g_modName)
         Finally
             dGovernmentHead = Nothing
         End Try
@@ -322,7 +322,7 @@ Public Class bGovernmentHead : Inherits BusinessCommon
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", g_modName)
+            Throw LANVOVEXError(ex, "RecordChanges", g_modName)
         End Try
     End Sub
 

@@ -99,7 +99,7 @@ Public Class bGovtChallanMaster
                 MinorHeadAllowed = IIf(IsDBNull(.Rows(0).Item("MinorHeadAllowed")), "", .Rows(0).Item("MinorHeadAllowed"))
             End With
         Catch ex As Exception
-            Throw (VSTLError(ex, "FillProperties", g_modName))
+            Throw (LANVOVEXError(ex, "FillProperties", g_modName))
         End Try
     End Sub
 
@@ -116,7 +116,7 @@ Public Class bGovtChallanMaster
                 .Rows(0).Item("MinorHeadAllowed") = IIf(MinorHeadAllowed = "", DBNull.Value, MinorHeadAllowed)
             End With
         Catch ex As Exception
-            Throw (VSTLError(ex, "FillRs", g_modName))
+            Throw (LANVOVEXError(ex, "FillRs", g_modName))
         End Try
     End Sub
 
@@ -132,7 +132,7 @@ Public Class bGovtChallanMaster
             End If
             rsSearch = Nothing
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetRecord", g_modName))
+            Throw (LANVOVEXError(ex, "GetRecord", g_modName))
         End Try
     End Function
     ''' <summary>
@@ -170,7 +170,7 @@ Public Class bGovtChallanMaster
             obj = Nothing
             InsertUpdateRecord = methodRes
         Catch ex As Exception
-            Throw (VSTLError(ex, "InsertUpdateRecord", g_modName))
+            Throw (LANVOVEXError(ex, "InsertUpdateRecord", g_modName))
         End Try
     End Function
 
@@ -185,7 +185,7 @@ Public Class bGovtChallanMaster
                 rsData = rsSearch.GetListBySubHead(strSubHeadList, IsRACode)
             End If
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetListBySubHead", g_modName))
+            Throw (LANVOVEXError(ex, "GetListBySubHead", g_modName))
         Finally
             rsSearch = Nothing
         End Try
@@ -235,7 +235,7 @@ Public Class bGovtChallanMaster
                 End If
             End With
         Catch ex As Exception
-            Throw (VSTLError(ex, "RecordChanges", g_modName))
+            Throw (LANVOVEXError(ex, "RecordChanges", g_modName))
         End Try
     End Sub
 

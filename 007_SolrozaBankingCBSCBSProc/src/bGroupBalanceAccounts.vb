@@ -57,7 +57,7 @@ Public Class bGroupBalanceAccounts
                 mvarBranchCode = CInt(IIf(IsDBNull(.Rows(0).Item("BranchCode")), 0, .Rows(0).Item("BranchCode")))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -73,7 +73,7 @@ Public Class bGroupBalanceAccounts
                 .Rows(0).Item("BranchCode") = IIf(BranchCode = 0, DBNull.Value, BranchCode)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -98,7 +98,7 @@ Public Class bGroupBalanceAccounts
                 End With
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -121,7 +121,7 @@ Public Class bGroupBalanceAccounts
             End If
             dGroupBalanceAccounts = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -147,7 +147,7 @@ Public Class bGroupBalanceAccounts
             End If
             InsertUpdateRecord = bOk
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -168,7 +168,7 @@ Public Class bGroupBalanceAccounts
             End If
             dGroupBalanceAccounts = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         End Try
     End Function
 
@@ -180,7 +180,7 @@ Public Class bGroupBalanceAccounts
         Try
             DeleteRecord = dGroupBalanceAccounts.DeleteRecord(pAcNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteRecord", g_modName)
+            Throw LANVOVEXError(ex, "DeleteRecord", g_modName)
         End Try
     End Function
 

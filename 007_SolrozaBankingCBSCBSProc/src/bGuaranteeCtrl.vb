@@ -253,7 +253,7 @@ Public Class bGuaranteeCtrl
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
 
         End Try
 
@@ -288,7 +288,7 @@ Public Class bGuaranteeCtrl
                 .Rows(0)("AppropGLAcNo") = IIf(AppropGLAcNo = 0, DBNull.Value, AppropGLAcNo)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -316,7 +316,7 @@ Public Class bGuaranteeCtrl
             End If
             oGuaranteeDat = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -364,7 +364,7 @@ Public Class bGuaranteeCtrl
             End With
             oGuaranteeDat = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -376,7 +376,7 @@ Public Class bGuaranteeCtrl
             GetList = oGuaranteeDat.GetList(pGetCondition)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         End Try
     End Function
 
@@ -394,7 +394,7 @@ Public Class bGuaranteeCtrl
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
 
         End Try
     End Function
@@ -449,7 +449,7 @@ Public Class bGuaranteeCtrl
             mvarIsForPassReject = False
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PassReject", g_modName)
+            Throw LANVOVEXError(ex, "PassReject", g_modName)
 
         End Try
     End Function
@@ -522,7 +522,7 @@ Public Class bGuaranteeCtrl
             obRunningNumber = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "StoreToHistory", g_modName)
+            Throw LANVOVEXError(ex, "StoreToHistory", g_modName)
 
         End Try
     End Function
@@ -575,7 +575,7 @@ Public Class bGuaranteeCtrl
             rs = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RestoreOldValuesOnReject", g_modName)
+            Throw LANVOVEXError(ex, "RestoreOldValuesOnReject", g_modName)
 
         End Try
     End Function
@@ -598,7 +598,7 @@ Public Class bGuaranteeCtrl
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "chkPrimaryKey", g_modName)
+            Throw LANVOVEXError(ex, "chkPrimaryKey", g_modName)
         End Try
     End Function
 End Class

@@ -88,7 +88,7 @@ Public Class bGuaranteeDocument
                 LimitNo = IIf(IsDBNull(.Rows(0)!LimitNo), 0, .Rows(0)!LimitNo)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -106,7 +106,7 @@ Public Class bGuaranteeDocument
                 .Rows(0)!LimitNo = LimitNo
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -131,7 +131,7 @@ Public Class bGuaranteeDocument
 
             oBusiness = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, modProcedureName, g_modName)
+            Throw LANVOVEXError(ex, modProcedureName, g_modName)
         End Try
     End Function
 
@@ -159,7 +159,7 @@ Public Class bGuaranteeDocument
             InsertUpdateRecord = oBusiness.InsertUpdateRecord(rsMain)
             oBusiness = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, modProcedureName, g_modName)
+            Throw LANVOVEXError(ex, modProcedureName, g_modName)
         End Try
     End Function
 
@@ -172,7 +172,7 @@ Public Class bGuaranteeDocument
             GetGntDocumentList = oBusiness.GetGntDocumentList(pAcno, pLimitNo)
             oBusiness = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, modProcedureName, g_modName)
+            Throw LANVOVEXError(ex, modProcedureName, g_modName)
         End Try
     End Function
 
@@ -190,7 +190,7 @@ Public Class bGuaranteeDocument
             End If
             myImage = CType(rsMain.Rows(0)!Document, Byte())
         Catch ex As Exception
-            Throw VSTLError(ex, modProcedureName, g_modName)
+            Throw LANVOVEXError(ex, modProcedureName, g_modName)
         End Try
     End Sub
 
@@ -205,7 +205,7 @@ Public Class bGuaranteeDocument
             End If
             rsMain.Rows(0)!Document = CType(myImage, Byte())
         Catch ex As Exception
-            Throw VSTLError(ex, modProcedureName, g_modName)
+            Throw LANVOVEXError(ex, modProcedureName, g_modName)
         End Try
     End Sub
 End Class

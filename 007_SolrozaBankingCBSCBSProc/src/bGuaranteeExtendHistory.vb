@@ -208,7 +208,7 @@ Public Class bGuaranteeExtendHistory
                 AuthoDate = !AuthoDate
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -240,7 +240,7 @@ Public Class bGuaranteeExtendHistory
                 !AuthoDate = IIf(IsDateNull(mvarAuthoDate), DBNull.Value, mvarAuthoDate)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -263,7 +263,7 @@ Public Class bGuaranteeExtendHistory
 
             oBusiness = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, modProcedureName, gModuleName)
+            Throw LANVOVEXError(ex, modProcedureName, gModuleName)
         End Try
     End Function
 
@@ -292,7 +292,7 @@ Public Class bGuaranteeExtendHistory
             ' properties match rsMain after the save.
             If InsertUpdateRecord = True Then FillProperties()
         Catch ex As Exception
-            Throw VSTLError(ex, modProcedureName, gModuleName)
+            Throw LANVOVEXError(ex, modProcedureName, gModuleName)
         End Try
     End Function
 
@@ -316,7 +316,7 @@ Public Class bGuaranteeExtendHistory
 
             oBusiness = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, modProcedureName, gModuleName)
+            Throw LANVOVEXError(ex, modProcedureName, gModuleName)
         End Try
     End Function
 End Class

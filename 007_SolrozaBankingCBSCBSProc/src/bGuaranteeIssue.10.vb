@@ -33,7 +33,7 @@ Partial Public Class bGuaranteeIssue
             Next
             MarkGuaranteeRetireAtDayEnd = True
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkGuaranteeRetireAtDayEnd", g_modName)
+            Throw LANVOVEXError(ex, "MarkGuaranteeRetireAtDayEnd", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -81,7 +81,7 @@ Partial Public Class bGuaranteeIssue
             End If
             GetAppropriationAmountForGuarantee = RoundOff(lAppropAmount, 1)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAppropriationAmountForGuarantee", g_modName)
+            Throw LANVOVEXError(ex, "GetAppropriationAmountForGuarantee", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -211,7 +211,7 @@ Partial Public Class bGuaranteeIssue
                 End With
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "RevertGuaranteeAppropriation", g_modName)
+            Throw LANVOVEXError(ex, "RevertGuaranteeAppropriation", g_modName)
         End Try
     End Function
 End Class

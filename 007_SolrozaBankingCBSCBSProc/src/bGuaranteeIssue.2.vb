@@ -20,7 +20,7 @@ Partial Public Class bGuaranteeIssue
 		
 		' Only the first row of rsMain is read, and any further rows are ignored. This read sits
 		' outside the Try, so an error from an empty table is raised directly and not wrapped by
-		' VSTLError.
+		' LANVOVEXError.
 		dRow = rsMain.Rows(0)
 		If IsNothing(dRow) Then Exit Sub
 		
@@ -137,7 +137,7 @@ Partial Public Class bGuaranteeIssue
             ' Any failure, such as a column missing from rsMain, is rethrown wrapped with this
             ' method's name and g_modName. Properties set before the failing line keep their new
             ' values, so the object can be left partly filled.
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
 		End Try
 		
 	End Sub

@@ -127,7 +127,7 @@ Partial Public Class bGuaranteeIssue
 
         Catch ex As Exception
             ' Wraps the error with the method name and module name before passing it on.
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
     ''' <summary>
@@ -160,7 +160,7 @@ Partial Public Class bGuaranteeIssue
             ddata = Nothing
             rst = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -185,7 +185,7 @@ Partial Public Class bGuaranteeIssue
                 GetRecordByGuaranteeNo = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByGuaranteeNo", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordByGuaranteeNo", g_modName)
         Finally
             data = Nothing
         End Try

@@ -109,7 +109,7 @@ Partial Public Class bGuaranteeIssue
             Return blnResult
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -229,7 +229,7 @@ Skipvouchers:
             objGntLimit = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
         End Try
 
     End Function
@@ -241,7 +241,7 @@ Skipvouchers:
             dRst = dGtnIssue.GetUnAuthorisedList(pBranchId, pGrnType, pSpr)
             Return dRst
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedList", g_modName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedList", g_modName)
         End Try
     End Function
 
@@ -253,7 +253,7 @@ Skipvouchers:
             dGtnIssue = Nothing
             Return dRst
         Catch ex As Exception
-            Throw VSTLError(ex, "GetGntIssuedList", g_modName)
+            Throw LANVOVEXError(ex, "GetGntIssuedList", g_modName)
         End Try
     End Function
 
@@ -386,7 +386,7 @@ Exit_Function:
             objGntLimit = Nothing
             Return (blnStatus)
         Catch ex As Exception
-            Throw VSTLError(ex, "PassIssue", g_modName)
+            Throw LANVOVEXError(ex, "PassIssue", g_modName)
         End Try
     End Function
 
@@ -448,7 +448,7 @@ Exit_Function:
                 ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0028")
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "RejectIssue", g_modName)
+            Throw LANVOVEXError(ex, "RejectIssue", g_modName)
         End Try
     End Function
 
@@ -521,7 +521,7 @@ Exit_Function:
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "PassCancel", g_modName)
+            Throw LANVOVEXError(ex, "PassCancel", g_modName)
         End Try
     End Function
 
@@ -542,7 +542,7 @@ Exit_Function:
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "RejectCancel", g_modName)
+            Throw LANVOVEXError(ex, "RejectCancel", g_modName)
         End Try
     End Function
 
@@ -590,7 +590,7 @@ Exit_Function:
 Exit_Function:
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PassRevoke", g_modName)
+            Throw LANVOVEXError(ex, "PassRevoke", g_modName)
         End Try
     End Function
 
@@ -610,7 +610,7 @@ Exit_Function:
                 ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0028")
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "RejectRevoke", g_modName)
+            Throw LANVOVEXError(ex, "RejectRevoke", g_modName)
         End Try
     End Function
 
@@ -694,7 +694,7 @@ InsertSuspenseAcEntries:
 Exit_Function:
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PassRetire", g_modName)
+            Throw LANVOVEXError(ex, "PassRetire", g_modName)
         Finally
             ' objacct is declared outside the Try so it can be disposed on every path,
             ' including early returns and exceptions.

@@ -19,7 +19,7 @@ Partial Public Class bGuaranteeIssue
             End If
         Catch ex As Exception
             ' The error is rethrown tagged with the method and module names.
-            Throw VSTLError(ex, "RejectRetire", g_modName)
+            Throw LANVOVEXError(ex, "RejectRetire", g_modName)
         End Try
     End Function
     Public Function PassInvoke(ByVal pAcno As Double, ByVal pGuaranteeNo As Integer, ByVal pSupervisor As Integer) As Boolean
@@ -58,7 +58,7 @@ Partial Public Class bGuaranteeIssue
                 ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0733")
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "PassInvoke", g_modName)
+            Throw LANVOVEXError(ex, "PassInvoke", g_modName)
         End Try
     End Function
     Public Function RejectInvoke(ByVal pAcno As Double, ByVal pGuaranteeNo As Integer, ByVal pSupervisor As Integer) As Boolean
@@ -73,7 +73,7 @@ Partial Public Class bGuaranteeIssue
                 ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0028")
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "RejectInvoke", g_modName)
+            Throw LANVOVEXError(ex, "RejectInvoke", g_modName)
         End Try
     End Function
 

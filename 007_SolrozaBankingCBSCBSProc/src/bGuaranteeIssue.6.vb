@@ -161,7 +161,7 @@ Partial Public Class bGuaranteeIssue
         Catch ex As Exception
             ' The exception is wrapped with the method and module name so the caller can tell
             ' where the audit step failed. Entries added before the failure are not removed here.
-            Throw VSTLError(ex, "RecordChanges", g_modName)
+            Throw LANVOVEXError(ex, "RecordChanges", g_modName)
         End Try
     End Sub
 

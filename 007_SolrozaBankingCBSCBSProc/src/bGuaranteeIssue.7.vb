@@ -152,7 +152,7 @@ Partial Public Class bGuaranteeIssue
         Catch ex As Exception
             ' Errors are rethrown with the method and module name, so callers handle
             ' exceptions as well as a False return.
-            Throw basGen.VSTLError(ex, "PostAcEntriesOnBGInvoke", g_modName)
+            Throw basGen.LANVOVEXError(ex, "PostAcEntriesOnBGInvoke", g_modName)
         Finally
             iDailyTransactions = Nothing
             iBGCtrl = Nothing
@@ -289,7 +289,7 @@ Partial Public Class bGuaranteeIssue
             End With
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "PostAcEntriesOnBGRevoke", g_modName)
+            Throw basGen.LANVOVEXError(ex, "PostAcEntriesOnBGRevoke", g_modName)
         End Try
 
     End Function

@@ -10,7 +10,7 @@ Partial Public Class bGuaranteeIssue
         Try
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "AddRecToIncomeLekage", g_modName)
+            Throw LANVOVEXError(ex, "AddRecToIncomeLekage", g_modName)
         End Try
     End Function
 
@@ -108,7 +108,7 @@ Partial Public Class bGuaranteeIssue
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "isValidForIssue", g_modName)
+            Throw LANVOVEXError(ex, "isValidForIssue", g_modName)
         End Try
     End Function
 
@@ -130,7 +130,7 @@ Partial Public Class bGuaranteeIssue
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidForRevoke", g_modName)
+            Throw LANVOVEXError(ex, "IsValidForRevoke", g_modName)
         End Try
     End Function
 
@@ -145,7 +145,7 @@ Partial Public Class bGuaranteeIssue
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidForInvoke", g_modName)
+            Throw LANVOVEXError(ex, "IsValidForInvoke", g_modName)
         End Try
     End Function
 
@@ -155,7 +155,7 @@ Partial Public Class bGuaranteeIssue
             GetListForGuaranteesToBeExtended = objData.GetListForGuaranteesToBeExtended(lngBranchId)
             objData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForGuaranteesToBeExtended", g_modName)
+            Throw LANVOVEXError(ex, "GetListForGuaranteesToBeExtended", g_modName)
         End Try
     End Function
     Private Function FetchDataFromHistory() As Boolean
@@ -195,7 +195,7 @@ Partial Public Class bGuaranteeIssue
             objData = Nothing
             rsTemp = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "FetchDataFromHistory", g_modName)
+            Throw LANVOVEXError(ex, "FetchDataFromHistory", g_modName)
         End Try
     End Function
 
@@ -255,7 +255,7 @@ Partial Public Class bGuaranteeIssue
 
             Return False
         Catch ex As Exception
-            Throw VSTLError(ex, "PassExtend", g_modName)
+            Throw LANVOVEXError(ex, "PassExtend", g_modName)
         End Try
     End Function
 
@@ -356,7 +356,7 @@ Partial Public Class bGuaranteeIssue
                 End With
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "PostAcEntriesOnBGExtend", g_modName)
+            Throw LANVOVEXError(ex, "PostAcEntriesOnBGExtend", g_modName)
         End Try
     End Function
 
@@ -416,7 +416,7 @@ Partial Public Class bGuaranteeIssue
             objHist = Nothing
             objLocHist = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "RejectExtend", g_modName)
+            Throw LANVOVEXError(ex, "RejectExtend", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -459,7 +459,7 @@ Partial Public Class bGuaranteeIssue
             End If
             Return blnSuccess
         Catch ex As Exception
-            Throw VSTLError(ex, "StoreGuaranteeExtendHistory", g_modName)
+            Throw LANVOVEXError(ex, "StoreGuaranteeExtendHistory", g_modName)
         End Try
     End Function
     Public Function MarkDocPrinted(ByVal pBranchCode As Integer, ByVal pAcNo As Double, ByVal pGuaranteeNo As Integer) As Boolean
@@ -467,7 +467,7 @@ Partial Public Class bGuaranteeIssue
             Dim objIssue As New Solroza.Banking.CBS.CBSData.dGuaranteeIssue
             MarkDocPrinted = objIssue.MarkDocPrinted(pBranchCode, pAcNo, pGuaranteeNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkDocPrinted", g_modName)
+            Throw LANVOVEXError(ex, "MarkDocPrinted", g_modName)
         End Try
     End Function
 

@@ -316,7 +316,7 @@ Public Class bGuaranteeLimit : Inherits BusinessCommon : Implements IDisposable
                 LCUsedLimitAmt = IIf(IsDBNull(.Rows(0).Item("LCUsedLimitAmt")), 0, .Rows(0).Item("LCUsedLimitAmt"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -357,7 +357,7 @@ Public Class bGuaranteeLimit : Inherits BusinessCommon : Implements IDisposable
                 .Rows(0).Item("LCUsedLimitAmt") = IIf(Me.LCUsedLimitAmt = 0, System.DBNull.Value, Me.LCUsedLimitAmt)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -376,7 +376,7 @@ Public Class bGuaranteeLimit : Inherits BusinessCommon : Implements IDisposable
             End If
             objData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -427,7 +427,7 @@ Public Class bGuaranteeLimit : Inherits BusinessCommon : Implements IDisposable
             objData = Nothing
             objCredit = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -470,7 +470,7 @@ Public Class bGuaranteeLimit : Inherits BusinessCommon : Implements IDisposable
             If GetBankNature = BankNature.vbCooperative Then GoTo label
 
             ' FetchWorkingDate's result is turned into a Date by CDate inside GetSecurityLineAmt.
-            ' A value that cannot convert throws, and the error is wrapped by VSTLError.
+            ' A value that cannot convert throws, and the error is wrapped by LANVOVEXError.
             curSecurityAmount = GetSecurityLineAmt(lngCustID, FetchWorkingDate(BranchCode))
             If Limit > curSecurityAmount Then
                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0770") & "|" 'Guarantee Limit exceeded Security line.No free security is available.
@@ -481,7 +481,7 @@ label:
 ExitFn:
             objCredit = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
         End Try
     End Function
 
@@ -498,7 +498,7 @@ ExitFn:
 
             objSecurity = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSecurityLineAmt", g_modName)
+            Throw LANVOVEXError(ex, "GetSecurityLineAmt", g_modName)
         End Try
     End Function
 
@@ -508,7 +508,7 @@ ExitFn:
             Dim objData As New CBSData.dGuaranteeLimit
             GetUnAuthorisedList = objData.GetUnAuthorisedList(pBranchCode, pSpr)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedList", g_modName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedList", g_modName)
         End Try
     End Function
 
@@ -542,7 +542,7 @@ ExitFn:
             End If
             objCredit = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "Pass", g_modName)
+            Throw LANVOVEXError(ex, "Pass", g_modName)
         End Try
     End Function
 
@@ -603,7 +603,7 @@ ExitFn:
 
 ExitFn:
         Catch ex As Exception
-            Throw VSTLError(ex, "Reject", g_modName)
+            Throw LANVOVEXError(ex, "Reject", g_modName)
         End Try
     End Function
 
@@ -664,7 +664,7 @@ ExitFn:
             objBrnMst = Nothing
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "getCharges", g_modName)
+            Throw LANVOVEXError(ex, "getCharges", g_modName)
         End Try
     End Function
 
@@ -731,7 +731,7 @@ ExitFn:
             objBrnMst = Nothing
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDefaultMinCharge", g_modName)
+            Throw LANVOVEXError(ex, "GetDefaultMinCharge", g_modName)
         End Try
     End Function
 
@@ -748,7 +748,7 @@ ExitFn:
             rsTemp = objData.GetLimitEntryTimeDtl(pAcno)
 
             ' Reads row 0 without checking the row count. An empty result throws, and the error is
-            ' wrapped by VSTLError. NoOfLimit is narrowed to Short.
+            ' wrapped by LANVOVEXError. NoOfLimit is narrowed to Short.
             pNoOfLimit = rsTemp.Rows(0).Item("NoOfLimit")
             pTotalAvailLmt = rsTemp.Rows(0).Item("TotalAvailLimit")
             pAvailLmtNet = rsTemp.Rows(0).Item("AvailLimit")
@@ -757,7 +757,7 @@ ExitFn:
             rsTemp = Nothing
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLimitEntryTimeDtl", g_modName)
+            Throw LANVOVEXError(ex, "GetLimitEntryTimeDtl", g_modName)
         End Try
     End Function
 

@@ -258,7 +258,7 @@ Public Class bGuaranteeMarginChange
             AdditionalChargesAmt = IIf(IsDBNull(Row("AdditionalChargesAmt")), 0, Row("AdditionalChargesAmt"))
 
         Catch exc As Exception
-            Throw VSTLError(exc, "FillProperties", g_modName)
+            Throw LANVOVEXError(exc, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -293,7 +293,7 @@ Public Class bGuaranteeMarginChange
             Row("AdditionalChargesAmt") = IIf(AdditionalChargesAmt = 0, 0, AdditionalChargesAmt)
 
         Catch exc As Exception
-            Throw VSTLError(exc, "FillRs", g_modName)
+            Throw LANVOVEXError(exc, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -314,7 +314,7 @@ Public Class bGuaranteeMarginChange
                 End If
             End If
         Catch exc As Exception
-            Throw VSTLError(exc, "GetRecord", g_modName)
+            Throw LANVOVEXError(exc, "GetRecord", g_modName)
         Finally
             objData = Nothing
             MsgString = Nothing
@@ -337,7 +337,7 @@ Public Class bGuaranteeMarginChange
                 End If
             End If
         Catch exc As Exception
-            Throw VSTLError(exc, "GetRecord", g_modName)
+            Throw LANVOVEXError(exc, "GetRecord", g_modName)
         Finally
             objData = Nothing
             MsgString = Nothing
@@ -521,7 +521,7 @@ Public Class bGuaranteeMarginChange
             objDataGuaranteeMarginChange = Nothing
             InsertUpdateRecord = UpValue
         Catch exc As Exception
-            Throw VSTLError(exc, "InsertUpdateRecord", CStr(UpValue))
+            Throw LANVOVEXError(exc, "InsertUpdateRecord", CStr(UpValue))
         Finally
             objDaily = Nothing
         End Try
@@ -532,7 +532,7 @@ Public Class bGuaranteeMarginChange
         Try
             GetUnAuthorisedList = objData.GetUnAuthorisedList(pBranchId)
         Catch exc As Exception
-            Throw VSTLError(exc, "GetUnAuthorisedList", g_modName)
+            Throw LANVOVEXError(exc, "GetUnAuthorisedList", g_modName)
         End Try
     End Function
 
@@ -594,7 +594,7 @@ Public Class bGuaranteeMarginChange
             IsValid = True
             objLimit = Nothing
         Catch exc As Exception
-            Throw VSTLError(exc, "IsValid", g_modName)
+            Throw LANVOVEXError(exc, "IsValid", g_modName)
         End Try
     End Function
 
@@ -769,7 +769,7 @@ Public Class bGuaranteeMarginChange
                 End If
             End If
         Catch exc As Exception
-            Throw VSTLError(exc, "PassRecord", g_modName)
+            Throw LANVOVEXError(exc, "PassRecord", g_modName)
         Finally
 
             objAccounts = Nothing
@@ -842,7 +842,7 @@ Public Class bGuaranteeMarginChange
             End With
             Return True
         Catch exc As Exception
-            Throw VSTLError(exc, "VoucherGeneration", g_modName)
+            Throw LANVOVEXError(exc, "VoucherGeneration", g_modName)
         End Try
     End Function
 
@@ -855,7 +855,7 @@ Public Class bGuaranteeMarginChange
             Dim objGuaraneeIssue As New dGuaranteeMarginChange
             RejectRecord = objGuaraneeIssue.RejectGuaranteeMargin(pAcno, pGuaranteeNo, pSupervisor, pSupvervisorDate, pAuthoNode)
         Catch exc As Exception
-            Throw VSTLError(exc, "RejectRecord", g_modName)
+            Throw LANVOVEXError(exc, "RejectRecord", g_modName)
         End Try
     End Function
 End Class

@@ -75,7 +75,7 @@ Public Class bGuardian
                 Name = IIf(IsDBNull(.Rows(0).Item("Name")), "", .Rows(0).Item("Name"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -96,7 +96,7 @@ Public Class bGuardian
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
 
     End Sub
@@ -128,7 +128,7 @@ Public Class bGuardian
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
 
     End Function
@@ -167,7 +167,7 @@ Public Class bGuardian
             End If
             Return ret
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
 
     End Function
@@ -205,7 +205,7 @@ Public Class bGuardian
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         End Try
 
     End Function
@@ -234,7 +234,7 @@ Public Class bGuardian
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveContents", g_modName)
+            Throw LANVOVEXError(ex, "RemoveContents", g_modName)
         End Try
 
     End Function

@@ -49,7 +49,7 @@ Public Class bGuardianColl
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "Item", g_modName)
+            Throw LANVOVEXError(ex, "Item", g_modName)
         End Try
 
     End Function
@@ -95,7 +95,7 @@ Public Class bGuardianColl
             objItem = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Add", g_modName)
+            Throw LANVOVEXError(ex, "Add", g_modName)
         End Try
 
 
@@ -129,7 +129,7 @@ Public Class bGuardianColl
 
             Exit Sub
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecords", g_modName)
+            Throw LANVOVEXError(ex, "GetRecords", g_modName)
         End Try
 
     End Sub
@@ -171,7 +171,7 @@ Public Class bGuardianColl
             Next
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillCollection", g_modName)
+            Throw LANVOVEXError(ex, "FillCollection", g_modName)
         End Try
 
     End Sub
@@ -191,7 +191,7 @@ Public Class bGuardianColl
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillCollection", g_modName)
+            Throw LANVOVEXError(ex, "FillCollection", g_modName)
         End Try
 
     End Sub

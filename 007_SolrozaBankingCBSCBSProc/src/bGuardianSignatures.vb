@@ -14,7 +14,7 @@ Public Class bGuardianSignatures
 #Region "Constants"
 
     ''' <summary>
-    ''' Passed to VSTLError so wrapped exceptions name this class.
+    ''' Passed to LANVOVEXError so wrapped exceptions name this class.
     ''' </summary>
     Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bGuardianSignatures"
 
@@ -402,7 +402,7 @@ Public Class bGuardianSignatures
                 mvarCitizenIdIssuePlace = CStr(IIf(IsDBNull(.Item("CitizenIdIssuePlace")), "", .Item("CitizenIdIssuePlace")))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -456,7 +456,7 @@ Public Class bGuardianSignatures
                 .Item("CitizenIdIssuePlace") = IIf(mvarCitizenIdIssuePlace = "", System.DBNull.Value, mvarCitizenIdIssuePlace)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -471,7 +471,7 @@ Public Class bGuardianSignatures
             ' still holds the empty table.
             If rsMain.Rows.Count <> 0 Then FillProperties() : Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             dGuardianSignatures = Nothing
         End Try
@@ -521,7 +521,7 @@ Public Class bGuardianSignatures
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             dGuardianSignatures = Nothing
         End Try
@@ -689,7 +689,7 @@ Public Class bGuardianSignatures
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         Finally
             runningNum = Nothing
             bHist = Nothing
@@ -704,7 +704,7 @@ Public Class bGuardianSignatures
             IsEntryUnAuthorised = dGuardianSignatures.IsEntryUnAuthorised(pCustNoMinor, pUnAuthoAutoNo)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsEntryUnAuthorised", gModuleName)
+            Throw LANVOVEXError(ex, "IsEntryUnAuthorised", gModuleName)
         End Try
     End Function
 
@@ -854,7 +854,7 @@ Public Class bGuardianSignatures
                 ErrorStr = "Record Not Found|"
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "PassRejectRecord", gModuleName)
+            Throw LANVOVEXError(ex, "PassRejectRecord", gModuleName)
         Finally
             ' The loaded table is cleared and disposed on every exit path, including the early
             ' returns above.
@@ -878,7 +878,7 @@ Public Class bGuardianSignatures
             ' Returns True only when a row was found.
             If rsMain.Rows.Count <> 0 Then FillProperties() : Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByCustmerId", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByCustmerId", gModuleName)
         Finally
             mobjCBSData = Nothing
         End Try
@@ -940,7 +940,7 @@ Public Class bGuardianSignatures
 
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "ReverseGuardianSignatures", gModuleName)
+            Throw LANVOVEXError(ex, "ReverseGuardianSignatures", gModuleName)
         Finally
             dGuardianSignatures = Nothing
 

@@ -66,7 +66,7 @@ Public Class bHajAcParameter
             dr.Item("CurrencyCode") = IIf(Currency = "", DBNull.Value, Currency)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -86,7 +86,7 @@ Public Class bHajAcParameter
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             d = Nothing
         End Try
@@ -111,7 +111,7 @@ Public Class bHajAcParameter
 
             InsertUpdateRecord = d.InsertUpdateRecord(rsMain)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             d = Nothing
         End Try
@@ -137,7 +137,7 @@ Public Class bHajAcParameter
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckHajAcNo", g_modName)
+            Throw LANVOVEXError(ex, "CheckHajAcNo", g_modName)
         Finally
             d = Nothing
         End Try
@@ -160,7 +160,7 @@ Public Class bHajAcParameter
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckBankHajAcNo", g_modName)
+            Throw LANVOVEXError(ex, "CheckBankHajAcNo", g_modName)
         Finally
             d = Nothing
         End Try

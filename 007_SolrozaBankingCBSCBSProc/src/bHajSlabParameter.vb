@@ -109,7 +109,7 @@ Public Class bHajSlabParameter
             dr.Item("EndDate") = GetDateForDB(EndDate)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -127,7 +127,7 @@ Public Class bHajSlabParameter
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             d = Nothing
         End Try
@@ -152,7 +152,7 @@ Public Class bHajSlabParameter
 
             InsertUpdateRecord = d.InsertUpdateRecord(rsMain)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -166,7 +166,7 @@ Public Class bHajSlabParameter
             rsMain = d.GetList(CurrencyCode)
             Return rsMain
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         End Try
     End Function
 
@@ -178,7 +178,7 @@ Public Class bHajSlabParameter
             rsMain = d.GetList(CurrencyCode, WDate)
             Return rsMain
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         End Try
     End Function
 
@@ -187,7 +187,7 @@ Public Class bHajSlabParameter
             Dim d As New dHajSlabParameter
 
             ' The slab must exist: with an empty result Rows(0) fails and the error is
-            ' rethrown through VSTLError.
+            ' rethrown through LANVOVEXError.
             GetRecord(CurrencyCode, pCode)
             dr = rsMain.Rows(0)
             ' Delete only marks the row; the deletion reaches the database through the same
@@ -197,7 +197,7 @@ Public Class bHajSlabParameter
 
             DeleteRecord = d.InsertUpdateRecord(rsMain)
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteRecord", g_modName)
+            Throw LANVOVEXError(ex, "DeleteRecord", g_modName)
         End Try
 
     End Function

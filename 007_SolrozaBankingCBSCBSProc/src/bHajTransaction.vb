@@ -288,7 +288,7 @@ Public Class bHajTransaction
             dr.Item("HajType") = IIf(HajType = "", DBNull.Value, HajType)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -307,7 +307,7 @@ Public Class bHajTransaction
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             dData = Nothing
         End Try
@@ -338,7 +338,7 @@ Public Class bHajTransaction
             If InsertUpdateRecord = True Then
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             dData = Nothing
         End Try
@@ -350,7 +350,7 @@ Public Class bHajTransaction
             dData = New dHajTransaction
             GetAutoNo = dData.GetAutoNo()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAutoNo", g_modName)
+            Throw LANVOVEXError(ex, "GetAutoNo", g_modName)
         Finally
             dData = Nothing
         End Try
@@ -366,7 +366,7 @@ Public Class bHajTransaction
             dData = New dHajTransaction
             GetRecordByDailyAutoNo = dData.GetRecordByDailyAutoNo(DailyAutoNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByDailyAutoNo", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordByDailyAutoNo", g_modName)
         Finally
             dData = Nothing
         End Try
@@ -386,7 +386,7 @@ Public Class bHajTransaction
                 GetRecordByDailyAutoNoTrnDate = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             dData = Nothing
         End Try
@@ -402,7 +402,7 @@ Public Class bHajTransaction
             dData = New dHajTransaction
             Return dData.Reject(DailyAutoNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "Reject", g_modName)
+            Throw LANVOVEXError(ex, "Reject", g_modName)
         Finally
             dData = Nothing
         End Try

@@ -226,7 +226,7 @@ Public Class bHistoryOfRemitCorr
     ''' With no rows, the properties keep their previous values. Nullable columns read DBNull as 0,
     ''' and string columns read it as an empty string through ToString. AutoNo, BranchCode,
     ''' TrnRemDetAuto and InstNo are converted directly, so DBNull in any of them throws and is
-    ''' rethrown through VSTLError.
+    ''' rethrown through LANVOVEXError.
     ''' </summary>
     Private Sub FillProperties()
         Try
@@ -296,7 +296,7 @@ Public Class bHistoryOfRemitCorr
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -346,7 +346,7 @@ Public Class bHistoryOfRemitCorr
                 .Item("Status") = mvarStatus
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -368,7 +368,7 @@ Public Class bHistoryOfRemitCorr
                 ResultData = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -396,7 +396,7 @@ Public Class bHistoryOfRemitCorr
             ' return value shows the outcome.
             FillProperties()
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -414,7 +414,7 @@ Public Class bHistoryOfRemitCorr
             objData = New CBSData.dHistoryOfRemitCorr
             ResultData = objData.UnAuthoRecordExistsForDD(pTrnDate, pInstAlpha, pInstNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "UnAuthoRecordExistsForDD", gModuleName)
+            Throw LANVOVEXError(ex, "UnAuthoRecordExistsForDD", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -432,7 +432,7 @@ Public Class bHistoryOfRemitCorr
             objData = New CBSData.dHistoryOfRemitCorr
             ResultData = objData.UnAuthoRecordExistsForBC(pTrnDate, pInstNo, pAcNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "UnAuthoRecordExistsForBC", gModuleName)
+            Throw LANVOVEXError(ex, "UnAuthoRecordExistsForBC", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -445,7 +445,7 @@ Public Class bHistoryOfRemitCorr
             Dim objData As New CBSData.dHistoryOfRemitCorr
             FunctionReturnValue = objData.GetUnAuthorisedList(pBranchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedList", gModuleName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedList", gModuleName)
         End Try
         Return FunctionReturnValue
     End Function
@@ -552,7 +552,7 @@ Public Class bHistoryOfRemitCorr
                 ResultData = .InsertUpdateRecord(DataUpdateEnum.Update)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "Pass", gModuleName)
+            Throw LANVOVEXError(ex, "Pass", gModuleName)
         Finally
             objHistory = Nothing
             objTrnRemit = Nothing
@@ -592,7 +592,7 @@ Public Class bHistoryOfRemitCorr
                 ResultData = .InsertUpdateRecord(DataUpdateEnum.Update)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "Reject", gModuleName)
+            Throw LANVOVEXError(ex, "Reject", gModuleName)
         Finally
             objHistory = Nothing
         End Try

@@ -193,7 +193,7 @@ Public Class bHoInwardChqTrn
                 ChequeType = IIf(IsDBNull(.Rows(0)("ChequeType")), 0, .Rows(0)("ChequeType"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -220,7 +220,7 @@ Public Class bHoInwardChqTrn
                 .Rows(0)("ChequeType") = IIf(ChequeType = 0, DBNull.Value, ChequeType)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
     Public Function GetRecord(ByVal lgAuto As Integer, Optional ByVal dt As DataTable = Nothing) As Boolean
@@ -241,7 +241,7 @@ Public Class bHoInwardChqTrn
             End If
             adoRs = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef UpdateMode As EnumClass.DataUpdateEnum) As Boolean
@@ -301,7 +301,7 @@ Public Class bHoInwardChqTrn
             adoRs = Nothing
             Return blnSuccess
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
 
         End Try
     End Function
@@ -366,7 +366,7 @@ Public Class bHoInwardChqTrn
             End If
             PassReject = blnSuccess
         Catch ex As Exception
-            Throw VSTLError(ex, "PassReject", g_modName)
+            Throw LANVOVEXError(ex, "PassReject", g_modName)
         Finally
             objChkBookStockHO = Nothing
             objBchkBookSum = Nothing
@@ -377,7 +377,7 @@ Public Class bHoInwardChqTrn
             Dim adoRs As New Solroza.Banking.CBS.CBSData.dHOInwardChqTrn
             GetListForAutho = adoRs.GetListForAuthorisation(pBranchId, pSpr)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAutho", g_modName)
+            Throw LANVOVEXError(ex, "GetListForAutho", g_modName)
         End Try
     End Function
 
@@ -397,7 +397,7 @@ Public Class bHoInwardChqTrn
             objInwChkTrn = Nothing
             GetListForValidation = rsTemp
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForValidation", g_modName)
+            Throw LANVOVEXError(ex, "GetListForValidation", g_modName)
         End Try
 
     End Function
@@ -441,7 +441,7 @@ Public Class bHoInwardChqTrn
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "isValidGeneral", g_modName)
+            Throw LANVOVEXError(ex, "isValidGeneral", g_modName)
         End Try
     End Function
 
@@ -458,7 +458,7 @@ Public Class bHoInwardChqTrn
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ValidStartNo", g_modName)
+            Throw LANVOVEXError(ex, "ValidStartNo", g_modName)
         Finally
             objComm = Nothing
         End Try
@@ -479,7 +479,7 @@ Public Class bHoInwardChqTrn
                 IsValid = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
         End Try
     End Function
 
@@ -497,7 +497,7 @@ Public Class bHoInwardChqTrn
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "isValidForIssue", g_modName)
+            Throw LANVOVEXError(ex, "isValidForIssue", g_modName)
         Finally
             mvarInwChkTrn = Nothing
         End Try
@@ -517,7 +517,7 @@ Public Class bHoInwardChqTrn
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "isValidBranch", g_modName)
+            Throw LANVOVEXError(ex, "isValidBranch", g_modName)
         End Try
     End Function
 

@@ -62,7 +62,7 @@ Public Class bHoliday
             Multiple = IIf(IsDBNull(rsTemp.Rows(0).Item("Multiple")), 0, rsTemp.Rows(0).Item("Multiple"))
             rsTemp = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
     Private Sub FillRs()
@@ -77,7 +77,7 @@ Public Class bHoliday
             rsTemp.Rows(0).Item("Multiple") = IIf(Multiple = 0, System.DBNull.Value, Multiple)
             rsTemp = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
     Public Function GetRecord(ByVal HolidayID As Short, Optional ByVal dt As DataTable = Nothing) As Boolean
@@ -94,7 +94,7 @@ Public Class bHoliday
             End If
             objData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -142,7 +142,7 @@ Public Class bHoliday
             objData = Nothing
             Return InsertUpdateRecord
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -156,7 +156,7 @@ Public Class bHoliday
             objData = Nothing
             GetList = rsTemp
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         End Try
     End Function
 
@@ -200,7 +200,7 @@ Public Class bHoliday
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", g_modName)
+            Throw LANVOVEXError(ex, "RecordChanges", g_modName)
         End Try
     End Sub
 End Class

@@ -73,7 +73,7 @@ Public Class bHotKey
             If rsMain.Rows.Count = 0 Then Return
             FillProperties(rsMain.Rows(0))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     Private Sub FillProperties(ByVal dr As DataRow)
@@ -81,12 +81,12 @@ Public Class bHotKey
             If IsNothing(dr) Then Return
             HotKey = dr("HotKey").ToString()
             ' ModuleCode has no null handling here, unlike the other fields. A null column raises
-            ' an error, which VSTLError wraps.
+            ' an error, which LANVOVEXError wraps.
             ModuleCode = dr("ModuleCode")
             Descr = dr("Descr").ToString()
             HotkeyID = GetShortValue(dr("HotkeyID"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     Private Sub FillRs()
@@ -95,7 +95,7 @@ Public Class bHotKey
             If rsMain.Rows.Count = 0 Then Return
             FillRs(rsMain.Rows(0))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     Private Sub FillRs(ByVal dr As DataRow)
@@ -108,7 +108,7 @@ Public Class bHotKey
             dr("Descr") = Descr.Trim()
             dr("HotkeyID") = HotkeyID
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     Public Function GetRecord(ByVal HotKey As String) As Boolean
@@ -123,7 +123,7 @@ Public Class bHotKey
             FillProperties()
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -159,7 +159,7 @@ Public Class bHotKey
                 Call ADDChangeHistory(CorrectedBranchCode, "HotKey", "HotkeyID", CStr(HotkeyID), "New HotkeyID " & CStr(HotkeyID), HotkeyID, 0, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, HotkeyID, 0.0, Nothing, Nothing, 0)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
 
     End Function
@@ -169,7 +169,7 @@ Public Class bHotKey
         Try
             Return objData.GetList()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 
@@ -211,7 +211,7 @@ Public Class bHotKey
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
     End Sub
 

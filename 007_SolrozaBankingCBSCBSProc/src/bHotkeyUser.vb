@@ -49,7 +49,7 @@ Public Class bHotKeyUser
             If rsMain.Rows.Count = 0 Then Return
             FillProperties(rsMain.Rows(0))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     Private Sub FillProperties(ByVal dr As DataRow)
@@ -58,10 +58,10 @@ Public Class bHotKeyUser
             HotKey = dr("HotKey").ToString()
             ModuleCode = dr("ModuleCode")
             ' ModuleCode and UserID have no null handling. A null in either column raises an
-            ' error, which VSTLError wraps.
+            ' error, which LANVOVEXError wraps.
             UserID = dr("UserID")
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     Private Sub FillRs()
@@ -70,7 +70,7 @@ Public Class bHotKeyUser
             If rsMain.Rows.Count = 0 Then Return
             FillRs(rsMain.Rows(0))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     Private Sub FillRs(ByVal dr As DataRow)
@@ -82,7 +82,7 @@ Public Class bHotKeyUser
             dr("ModuleCode") = ModuleCode
             dr("UserID") = UserID
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     Public Function GetRecord(ByVal HotKey As String, ByVal UserID As Integer) As Boolean
@@ -95,7 +95,7 @@ Public Class bHotKeyUser
             FillProperties()
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -118,7 +118,7 @@ Public Class bHotKeyUser
             InsertUpdateRecord = objData.InsertUpdateRecord(rsMain)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
 
     End Function
@@ -127,7 +127,7 @@ Public Class bHotKeyUser
         Try
             Return objData.GetList(UserID)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 
@@ -138,7 +138,7 @@ Public Class bHotKeyUser
         Try
             Return objData.Delete(HotKey, UserID)
         Catch ex As Exception
-            Throw VSTLError(ex, "Delete", gModuleName)
+            Throw LANVOVEXError(ex, "Delete", gModuleName)
         End Try
     End Function
 

@@ -6,7 +6,7 @@ Imports Solroza.Banking.CBS.CBSData
 Imports System.Data.SqlClient
 
 Partial Public Class bibc
-    Inherits CBSProc.BusinessCommon
+    Inherits Solroza.Banking.CBS.CBSProc.BusinessCommon
 
     Private Function fPostAcEntriesForChqByClr(ByRef pWorkingDate As Object) As Boolean
         Dim objTransactions As bClearingTransactions
@@ -99,7 +99,7 @@ Partial Public Class bibc
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "fPostAcEntriesForChqByClr", g_modName)
+            Throw LANVOVEXError(ex, "fPostAcEntriesForChqByClr", g_modName)
         End Try
     End Function
 
@@ -122,7 +122,7 @@ Partial Public Class bibc
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidReturn", g_modName)
+            Throw LANVOVEXError(ex, "IsValidReturn", g_modName)
         End Try
     End Function
 
@@ -152,7 +152,7 @@ Partial Public Class bibc
             End If
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "LcCancellationVoucher", g_modName)
+            Throw LANVOVEXError(ex, "LcCancellationVoucher", g_modName)
         End Try
     End Function
 
@@ -167,7 +167,7 @@ Partial Public Class bibc
         Dim mScrollID As Integer
         Try
             ' Rows(0) needs GetLcControl to return at least one row for the currency. An empty
-            ' table throws here, and the exception is rethrown through VSTLError. A DBNull in
+            ' table throws here, and the exception is rethrown through LANVOVEXError. A DBNull in
             ' any GL column becomes 0.
             mLcControlTable = objLCMasterData.GetLcControl(pCurrencyCode)
             mGlAcNumber = IIf(IsDBNull(mLcControlTable.Rows(0)("ContralAssetGLAcNo")), 0, mLcControlTable.Rows(0)("ContralAssetGLAcNo"))
@@ -195,7 +195,7 @@ Partial Public Class bibc
             End If
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "CncellationVoucherPosting", g_modName)
+            Throw LANVOVEXError(ex, "CncellationVoucherPosting", g_modName)
         End Try
     End Function
 
@@ -224,7 +224,7 @@ Partial Public Class bibc
             End If
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "LcReverSalVoucher", g_modName)
+            Throw LANVOVEXError(ex, "LcReverSalVoucher", g_modName)
         End Try
     End Function
 
@@ -264,7 +264,7 @@ Partial Public Class bibc
             End If
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "VoucherPosting", g_modName)
+            Throw LANVOVEXError(ex, "VoucherPosting", g_modName)
         End Try
     End Function
 
@@ -325,7 +325,7 @@ Partial Public Class bibc
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "VoucherGeneration", g_modName)
+            Throw LANVOVEXError(ex, "VoucherGeneration", g_modName)
         End Try
     End Function
 
@@ -436,7 +436,7 @@ Partial Public Class bibc
             End If
             Return pStr
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetIntAmt", g_modName)
+            Throw LANVOVEXError(ex, "fGetIntAmt", g_modName)
         Finally
             objData = Nothing
             objRs = Nothing
@@ -475,7 +475,7 @@ Partial Public Class bibc
     End Function
 
     ''' <summary>
-    ''' Unlike the lookup methods in this class, an exception here is rethrown through VSTLError
+    ''' Unlike the lookup methods in this class, an exception here is rethrown through LANVOVEXError
     ''' rather than turned into a return value.
     ''' </summary>
     Public Function InsertIntoDrawerAcceptorTable(ByVal iCode As Integer, ByVal iName As String, ByVal iAddress1 As String, ByVal iAddress2 As String, ByVal iAddress3 As String, ByVal iDrawerAcceptor As Short, ByVal iAddEdit As Short) As Boolean
@@ -483,7 +483,7 @@ Partial Public Class bibc
             Dim objData As New dIBC
             Return objData.InsertIntoDrawerAcceptorTable(iCode, iName, iAddress1, iAddress2, iAddress3, iDrawerAcceptor, iAddEdit)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertIntoDrawerAcceptorTable", g_modName)
+            Throw LANVOVEXError(ex, "InsertIntoDrawerAcceptorTable", g_modName)
         End Try
     End Function
 

@@ -55,7 +55,7 @@ Public Class bIBITITEM
                 dr("Descr") = Descr
             End With
         Catch exp As Exception
-            Throw VSTLError(exp, "FillRs", g_modName)
+            Throw LANVOVEXError(exp, "FillRs", g_modName)
         End Try
     End Sub
     Public Function GetRecord(ByVal pCode As Integer) As Boolean
@@ -71,7 +71,7 @@ Public Class bIBITITEM
                 GetRecord = True
             End If
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecord", g_modName)
+            Throw LANVOVEXError(exp, "GetRecord", g_modName)
         Finally
             objCBSDB = Nothing
         End Try
@@ -100,7 +100,7 @@ Public Class bIBITITEM
             End If
             InsertUpdateRecord = blnRetVal
         Catch exp As Exception
-            Throw VSTLError(exp, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(exp, "InsertUpdateRecord", g_modName)
         Finally
             dbIBITITEM = Nothing
         End Try
@@ -111,7 +111,7 @@ Public Class bIBITITEM
             objIBITITEM = New CBSData.dIBITITEM
             GetAutoNo = objIBITITEM.GetAutoNo()
         Catch exp As Exception
-            Throw VSTLError(exp, "GetAutoNo", g_modName)
+            Throw LANVOVEXError(exp, "GetAutoNo", g_modName)
         Finally
             objIBITITEM = Nothing
         End Try
@@ -123,7 +123,7 @@ Public Class bIBITITEM
             objIBITITEM = New CBSData.dIBITITEM
             GetList = objIBITITEM.GetList()
         Catch exp As Exception
-            Throw VSTLError(exp, "GetList", g_modName)
+            Throw LANVOVEXError(exp, "GetList", g_modName)
         Finally
             objIBITITEM = Nothing
         End Try

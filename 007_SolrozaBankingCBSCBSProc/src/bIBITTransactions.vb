@@ -13,7 +13,7 @@ Imports Solroza.Banking.CBS.Enums.EnumClass
 Public Class bIBITTransactions : Inherits BusinessCommon
 
     ''' <summary>
-    ''' Module name passed to VSTLError, so wrapped exceptions name this class.
+    ''' Module name passed to LANVOVEXError, so wrapped exceptions name this class.
     ''' </summary>
     Const g_modName As String = "bIBITTransactions"
 
@@ -506,7 +506,7 @@ Public Class bIBITTransactions : Inherits BusinessCommon
             End If
             lconIBIT = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
 
     End Function
@@ -545,7 +545,7 @@ Public Class bIBITTransactions : Inherits BusinessCommon
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
 
     End Function
@@ -561,7 +561,7 @@ Public Class bIBITTransactions : Inherits BusinessCommon
             GetListForAuthorisation = lconIBIT.GetListForAuthorisation(pInd, pTrnDate, pBranchCode)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthorisation", g_modName)
+            Throw LANVOVEXError(ex, "GetListForAuthorisation", g_modName)
         End Try
 
     End Function
@@ -574,7 +574,7 @@ Public Class bIBITTransactions : Inherits BusinessCommon
             GetListForResp = lconIBIT.GetListForResp(pInd, pIBITItemCode, pOBranchCode, pOTrnDate, pWorkingDate, pBranchCode)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForResp", g_modName)
+            Throw LANVOVEXError(ex, "GetListForResp", g_modName)
         End Try
 
     End Function
@@ -663,7 +663,7 @@ Public Class bIBITTransactions : Inherits BusinessCommon
             lconIBIT = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PassReject", g_modName)
+            Throw LANVOVEXError(ex, "PassReject", g_modName)
         End Try
 
     End Function
@@ -768,7 +768,7 @@ Public Class bIBITTransactions : Inherits BusinessCommon
             oBk = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateVoucher", g_modName)
+            Throw LANVOVEXError(ex, "GenerateVoucher", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -872,7 +872,7 @@ Public Class bIBITTransactions : Inherits BusinessCommon
             IsValid = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -888,7 +888,7 @@ Public Class bIBITTransactions : Inherits BusinessCommon
             If mvarRContraAcno > 0 Then myac.GetAcAlpha_Name_Currency(mvarRContraAcno, "", RContraAcnoName, "")
             myac = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "FillOtherProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillOtherProperties", g_modName)
         End Try
     End Function
 End Class

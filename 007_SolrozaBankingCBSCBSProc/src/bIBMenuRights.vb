@@ -68,7 +68,7 @@ Public Class bIBMenuRights
                 AccessRights = IIf(IsDBNull(.Rows(0)("AccessRights")), "", .Rows(0)("AccessRights"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 #End Region
@@ -84,7 +84,7 @@ Public Class bIBMenuRights
                 .Rows(0)("AccessRights") = IIf(AccessRights = "", DBNull.Value, AccessRights)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 #End Region
@@ -105,7 +105,7 @@ Public Class bIBMenuRights
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, cMethName, g_modName)
+            Throw LANVOVEXError(ex, cMethName, g_modName)
         End Try
     End Function
 #End Region
@@ -137,7 +137,7 @@ Public Class bIBMenuRights
             Return retRS
 
         Catch ex As Exception
-            Throw VSTLError(ex, cMethName, g_modName)
+            Throw LANVOVEXError(ex, cMethName, g_modName)
         End Try
     End Function
 #End Region

@@ -184,7 +184,7 @@ Public Class bIBTaxPayment
 			End With
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetRecord", gModuleName)
+			Throw LANVOVEXError(ex, "GetRecord", gModuleName)
 		End Try
 	End Function
 
@@ -213,7 +213,7 @@ Public Class bIBTaxPayment
 			End With
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+			Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 		End Try
 	End Function
 End Class

@@ -8,7 +8,7 @@ Imports Solroza.Banking.CBS.CBSData
 Public Class bIBTrnLmtMaster
     Inherits BusinessCommon
     ''' <summary>
-    ''' Passed to VSTLError so that a wrapped exception names this class.
+    ''' Passed to LANVOVEXError so that a wrapped exception names this class.
     ''' </summary>
     Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bIBTrnLmtMaster"
 
@@ -452,9 +452,9 @@ Public Class bIBTrnLmtMaster
                 End If
             End With
         Catch ex As Exception
-            ' Every failure, including one from the data layer, is rethrown through VSTLError with
+            ' Every failure, including one from the data layer, is rethrown through LANVOVEXError with
             ' this method's name.
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
 
     End Function
@@ -492,9 +492,9 @@ Public Class bIBTrnLmtMaster
             End With
 
         Catch ex As Exception
-            ' Every failure is rethrown through VSTLError with this method's name, the same as in
+            ' Every failure is rethrown through LANVOVEXError with this method's name, the same as in
             ' GetRecord.
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 

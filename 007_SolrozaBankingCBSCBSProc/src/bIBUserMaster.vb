@@ -1214,7 +1214,7 @@ Public Class bIBUserMaster
             objoldFunctions = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, Procname, g_modName)
+            Throw LANVOVEXError(ex, Procname, g_modName)
         End Try
     End Sub
 
@@ -1390,7 +1390,7 @@ Public Class bIBUserMaster
             End With
             objoldFunctions = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, Procname, g_modName)
+            Throw LANVOVEXError(ex, Procname, g_modName)
         End Try
     End Sub
 
@@ -1405,7 +1405,7 @@ Public Class bIBUserMaster
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, Procname, g_modName)
+            Throw LANVOVEXError(ex, Procname, g_modName)
         Finally
             objData = Nothing
         End Try
@@ -1423,7 +1423,7 @@ Public Class bIBUserMaster
                 GetRecordByCustID = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, Procname, g_modName)
+            Throw LANVOVEXError(ex, Procname, g_modName)
         Finally
             objData = Nothing
         End Try
@@ -1523,7 +1523,7 @@ Public Class bIBUserMaster
             objData = Nothing
             InsertUpdateRecord = bReturn
         Catch ex As Exception
-            Throw VSTLError(ex, Procname, g_modName)
+            Throw LANVOVEXError(ex, Procname, g_modName)
         Finally
             objData = Nothing
         End Try
@@ -1536,7 +1536,7 @@ Public Class bIBUserMaster
             objData = New dIBUserMaster
             GetRsForPinGenerate = objData.GetRsForPinGenerate(pBranch, pFromCustId, pToCustId, pGenMode)
         Catch ex As Exception
-            Throw VSTLError(ex, Procname, g_modName)
+            Throw LANVOVEXError(ex, Procname, g_modName)
         Finally
             objData = Nothing
         End Try
@@ -1549,7 +1549,7 @@ Public Class bIBUserMaster
             objData = New dIBUserMaster
             GetRsSessionReject = objData.GetRsSessionReject(pBranch, pAcType, pAcno, pGenMode)
         Catch ex As Exception
-            Throw VSTLError(ex, Procname, g_modName)
+            Throw LANVOVEXError(ex, Procname, g_modName)
         Finally
             objData = Nothing
         End Try
@@ -1563,7 +1563,7 @@ Public Class bIBUserMaster
             objData = New dIBUserMaster
             GetRsForPinPrinting = objData.GetRsForPinPrinting(pBranch, pFromCustId, pToCustId, pUserIds, pForMobileWeb, pIncludeTrnPin)
         Catch ex As Exception
-            Throw VSTLError(ex, Procname, g_modName)
+            Throw LANVOVEXError(ex, Procname, g_modName)
         Finally
             objData = Nothing
         End Try
@@ -1576,7 +1576,7 @@ Public Class bIBUserMaster
             objData = New dIBUserMaster
             GetRsForTrnPinGenerate = objData.GetRsForTrnPinGenerate(pBranch, pGenFor, pGenMode, pFromCustId, pToCustId)
         Catch ex As Exception
-            Throw VSTLError(ex, Procname, g_modName)
+            Throw LANVOVEXError(ex, Procname, g_modName)
         Finally
             objData = Nothing
         End Try
@@ -1589,7 +1589,7 @@ Public Class bIBUserMaster
             objData = New dIBUserMaster
             GetRsForTrnPinPrinting = objData.GetRsForTrnPinPrinting(pBranch, pFromCustId, pToCustId, pUserIds, pForMobileWeb)
         Catch ex As Exception
-            Throw VSTLError(ex, Procname, g_modName)
+            Throw LANVOVEXError(ex, Procname, g_modName)
         Finally
             objData = Nothing
         End Try
@@ -1602,7 +1602,7 @@ Public Class bIBUserMaster
             objData = New dIBUserMaster
             UpdateByExecuteCmd = objData.UpdateByExecuteCmd(strQuery, pCustId, pUserID, pWorkingDate)
         Catch ex As Exception
-            Throw VSTLError(ex, Procname, g_modName)
+            Throw LANVOVEXError(ex, Procname, g_modName)
         Finally
             objData = Nothing
         End Try
@@ -1615,7 +1615,7 @@ Public Class bIBUserMaster
             objData = New dIBUserMaster
             GetNextMemberID = objData.GetNextMemberID(iPrefUserID)
         Catch ex As Exception
-            Throw VSTLError(ex, Procname, g_modName)
+            Throw LANVOVEXError(ex, Procname, g_modName)
         Finally
             objData = Nothing
         End Try
@@ -1628,7 +1628,7 @@ Public Class bIBUserMaster
             objData = New dIBUserMaster
             CheckCustIDExists = objData.CheckCustIDExists(pCustomerNo, poutPrefUserID, poutUserID)
         Catch ex As Exception
-            Throw VSTLError(ex, Procname, g_modName)
+            Throw LANVOVEXError(ex, Procname, g_modName)
         Finally
             objData = Nothing
         End Try
@@ -1652,7 +1652,7 @@ Public Class bIBUserMaster
             objData = New dIBUserMaster
             UpdateCustIBPrefID = objData.UpdateCustIBPrefID(pCustomerNo, pIBPrefUserID, pCustEMail, pTransEMail, pEmailPwdRequired, pMobNo, pProviderId, pSMSPwdRequired, pEBankAllowed, pThumbImpressionReq, pSecurityQuestionReq, pImageCaptchaReq, pAllowAddressType)
         Catch ex As Exception
-            Throw VSTLError(ex, Procname, g_modName)
+            Throw LANVOVEXError(ex, Procname, g_modName)
         Finally
             objData = Nothing
         End Try
@@ -1671,7 +1671,7 @@ Public Class bIBUserMaster
             lPinNum = CInt(BitConverter.ToUInt32(bytRandom, 0) Mod 100000001UI)
             GeneratePin = Left(objoldFunctions.Encrypt3Des(lPinNum, oldFunctions.eSoftware.General), 8)
         Catch ex As Exception
-            Throw VSTLError(ex, Procname, g_modName)
+            Throw LANVOVEXError(ex, Procname, g_modName)
         Finally
             objoldFunctions = Nothing
         End Try
@@ -1684,7 +1684,7 @@ Public Class bIBUserMaster
             objData = New dIBUserMaster
             AddInIBPinPrintHistory = objData.AddInIBPinPrintHistory(pPinType, pCustId, pUserID, pPrintDateTime, pWorkingDate, pOpr, pNode, pClientIP)
         Catch ex As Exception
-            Throw VSTLError(ex, Procname, g_modName)
+            Throw LANVOVEXError(ex, Procname, g_modName)
         Finally
             objData = Nothing
         End Try

@@ -4,7 +4,7 @@
 ''' </summary>
 Public Class bICCRemDtlCol : Inherits BusinessCommon : Implements IEnumerable
 	''' <summary>
-	''' Passed to VSTLError as the module name for every wrapped error.
+	''' Passed to LANVOVEXError as the module name for every wrapped error.
 	''' </summary>
 	Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bIBUserMaster"
 
@@ -56,7 +56,7 @@ Public Class bICCRemDtlCol : Inherits BusinessCommon : Implements IEnumerable
                 Item = mColICCRem.Item(Index)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "Item", g_modName)
+            Throw LANVOVEXError(ex, "Item", g_modName)
         End Try
     End Function
 
@@ -97,7 +97,7 @@ Public Class bICCRemDtlCol : Inherits BusinessCommon : Implements IEnumerable
 			mColICCRem.Add(l_BillPayment, l_Index)
 			Add = True
 		Catch ex As Exception
-			Throw VSTLError(ex, "Add", g_modName)
+			Throw LANVOVEXError(ex, "Add", g_modName)
 		End Try
 	End Function
 
@@ -123,7 +123,7 @@ Public Class bICCRemDtlCol : Inherits BusinessCommon : Implements IEnumerable
             l_dICCRem = Nothing
             GetRecords = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecords", g_modName)
+            Throw LANVOVEXError(ex, "GetRecords", g_modName)
         End Try
     End Function
 
@@ -158,7 +158,7 @@ Public Class bICCRemDtlCol : Inherits BusinessCommon : Implements IEnumerable
                     )
             Next
         Catch ex As Exception
-            Throw VSTLError(ex, "FillCollection", g_modName)
+            Throw LANVOVEXError(ex, "FillCollection", g_modName)
         End Try
     End Sub
 
@@ -173,7 +173,7 @@ Public Class bICCRemDtlCol : Inherits BusinessCommon : Implements IEnumerable
                 Next i
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveContents", g_modName)
+            Throw LANVOVEXError(ex, "RemoveContents", g_modName)
         End Try
     End Sub
 

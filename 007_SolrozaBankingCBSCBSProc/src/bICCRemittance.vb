@@ -546,7 +546,7 @@ Partial Public Class bICCRemittance
                 AdviceNumber = IIf(IsDBNull(.Item("AdviceNumber")), 0, .Item("AdviceNumber"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
 
     End Sub
@@ -638,7 +638,7 @@ Partial Public Class bICCRemittance
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -656,7 +656,7 @@ Partial Public Class bICCRemittance
             vColRemtBatch = New bICCRemDtlCol
             vColOrgBatch = New bICCRemDtlCol
         Catch ex As Exception
-            Throw VSTLError(ex, "Class_Initialize_Renamed", g_modName)
+            Throw LANVOVEXError(ex, "Class_Initialize_Renamed", g_modName)
         End Try
     End Sub
 
@@ -712,7 +712,7 @@ Partial Public Class bICCRemittance
             End If
             dsICCRemittance = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -890,7 +890,7 @@ Partial Public Class bICCRemittance
             objdICCRemittance = Nothing
             objdICCRemittance = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -1054,7 +1054,7 @@ Partial Public Class bICCRemittance
             TempObj = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fMarkICCRecAuthorised", g_modName)
+            Throw LANVOVEXError(ex, "fMarkICCRecAuthorised", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -1130,7 +1130,7 @@ Partial Public Class bICCRemittance
             TempObj = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fMarkICCIBCRecRevoke", g_modName)
+            Throw LANVOVEXError(ex, "fMarkICCIBCRecRevoke", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -1225,7 +1225,7 @@ Partial Public Class bICCRemittance
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
         End Try
 
     End Function
@@ -1242,7 +1242,7 @@ Partial Public Class bICCRemittance
         Try
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "fIsValidEntry", g_modName)
+            Throw LANVOVEXError(ex, "fIsValidEntry", g_modName)
         End Try
 
     End Function
@@ -1265,7 +1265,7 @@ Partial Public Class bICCRemittance
             fIsValidBranch = mBranch.GetRecord(pBranchCode)
             mBranch = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "fIsValidBranch", g_modName)
+            Throw LANVOVEXError(ex, "fIsValidBranch", g_modName)
         End Try
     End Function
 
@@ -1289,7 +1289,7 @@ Partial Public Class bICCRemittance
             fValidAccounts = Accounts.GetRecord(pAcNo, vcSundryRsType, 0, 0.0F, True, True)
             Accounts = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "fValidAccounts", g_modName)
+            Throw LANVOVEXError(ex, "fValidAccounts", g_modName)
         End Try
     End Function
 
@@ -1357,7 +1357,7 @@ Partial Public Class bICCRemittance
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fIsBillValidForRemittance", g_modName)
+            Throw LANVOVEXError(ex, "fIsBillValidForRemittance", g_modName)
         End Try
     End Function
 
@@ -1384,7 +1384,7 @@ Partial Public Class bICCRemittance
             End If
             mBankparameters = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "sSetGLACNO", g_modName)
+            Throw LANVOVEXError(ex, "sSetGLACNO", g_modName)
         End Try
     End Sub
 
@@ -1403,7 +1403,7 @@ Partial Public Class bICCRemittance
             objdBillsControl = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetBillTypeForRemittance", g_modName)
+            Throw LANVOVEXError(ex, "fGetBillTypeForRemittance", g_modName)
         End Try
     End Function
 

@@ -69,7 +69,7 @@ Public Class bIMFCode
                     LangId = IIf(IsDBNull(.Item("LangId")), "", .Item("LangId"))
                     brlf = IIf(IsDBNull(.Item("brlf")), "", .Item("brlf"))
                 Catch ex As Exception
-                    Throw VSTLError(ex, "FillProperties", gModuleName)
+                    Throw LANVOVEXError(ex, "FillProperties", gModuleName)
                 End Try
             End With
         End If
@@ -108,7 +108,7 @@ Public Class bIMFCode
 
                 End If
             Catch ex As Exception
-                Throw VSTLError(ex, "FillRs", gModuleName)
+                Throw LANVOVEXError(ex, "FillRs", gModuleName)
             End Try
         End If
     End Sub
@@ -129,7 +129,7 @@ Public Class bIMFCode
             End If
             cIMFCode = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -168,7 +168,7 @@ Public Class bIMFCode
 
             InsertUpdateRecord = bReturn
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -216,7 +216,7 @@ Public Class bIMFCode
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
     End Sub
     Public Function GetAutoNo() As Integer
@@ -225,7 +225,7 @@ Public Class bIMFCode
             cIMFCode = New CBSData.dIMFCode
             Return cIMFCode.GetAutoNo()
         Catch ex As Exception
-            Throw VSTLError(ex, "AutoNo", gModuleName)
+            Throw LANVOVEXError(ex, "AutoNo", gModuleName)
         Finally
             cIMFCode = Nothing
         End Try
@@ -247,7 +247,7 @@ Public Class bIMFCode
             End If
             cIMFCode = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetIMFIDLeave", gModuleName)
+            Throw LANVOVEXError(ex, "GetIMFIDLeave", gModuleName)
         End Try
     End Function
 End Class

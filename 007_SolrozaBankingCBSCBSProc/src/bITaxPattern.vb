@@ -230,7 +230,7 @@ Public Class bITaxPattern
     Private Sub FillProperties()
         Try
             ' CShort throws for stored values outside -32768 to 32767, and that error is rethrown
-            ' through VSTLError.
+            ' through LANVOVEXError.
             ITAXNo = CShort(IIf(IsDBNull(rsMain.Rows(0).Item("ITAXNo")), 0, rsMain.Rows(0).Item("ITAXNo")))
             ITAXRate = CDec(IIf(IsDBNull(rsMain.Rows(0).Item("ITAXRate")), 0, rsMain.Rows(0).Item("ITAXRate")))
             StartingDate = IIf(IsDBNull(rsMain.Rows(0).Item("StartingDate")), System.DBNull.Value, rsMain.Rows(0).Item("StartingDate"))
@@ -251,7 +251,7 @@ Public Class bITaxPattern
             Description = IIf(IsDBNull(rsMain.Rows(0).Item("Description")), "", rsMain.Rows(0).Item("Description"))
             Limit = CDec(IIf(IsDBNull(rsMain.Rows(0).Item("Limit")), 0, rsMain.Rows(0).Item("Limit")))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -287,7 +287,7 @@ Public Class bITaxPattern
             dr.Item("Limit") = IIf(IsDBNull(Limit), System.DBNull.Value, Limit)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -307,7 +307,7 @@ Public Class bITaxPattern
                 objData = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -326,7 +326,7 @@ Public Class bITaxPattern
                 objData = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByDateCondition", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordByDateCondition", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -386,7 +386,7 @@ Public Class bITaxPattern
             End If
             Return iRes
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -429,7 +429,7 @@ Public Class bITaxPattern
             ' StDate or when either save returns False.
             UpdateRateChange = True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateRateChange", g_modName)
+            Throw LANVOVEXError(ex, "UpdateRateChange", g_modName)
         Finally
             objData = Nothing
             rsData = Nothing
@@ -451,7 +451,7 @@ Public Class bITaxPattern
             Else
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForRateChange", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordForRateChange", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -475,7 +475,7 @@ Public Class bITaxPattern
                 GetList = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         Finally
             objDIProfile = Nothing
             ' Clearing the local variable does not affect the table already assigned as the return
@@ -501,7 +501,7 @@ Public Class bITaxPattern
                 GetListForEdit = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         Finally
             objDIProfile = Nothing
             rsMain = Nothing
@@ -518,7 +518,7 @@ Public Class bITaxPattern
             GetListForAuthorisation = objDIProfile.GetListForAuthorisation(pBranchCode, pSpr)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthorisation", g_modName)
+            Throw LANVOVEXError(ex, "GetListForAuthorisation", g_modName)
         Finally
             objDIProfile = Nothing
 
@@ -548,7 +548,7 @@ Public Class bITaxPattern
             ' matches intITAXNo and vStartDate.
             PassReject = True
         Catch ex As Exception
-            Throw VSTLError(ex, "PassReject", g_modName)
+            Throw LANVOVEXError(ex, "PassReject", g_modName)
         End Try
     End Function
 
@@ -571,7 +571,7 @@ Public Class bITaxPattern
             FillProperties()
             GetRecordForPatternAndDate = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForPatternAndDate", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordForPatternAndDate", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -585,7 +585,7 @@ Public Class bITaxPattern
         Try
             Return objData.CheckDuplicate(ITaxNo, StDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckDuplicate", g_modName)
+            Throw LANVOVEXError(ex, "CheckDuplicate", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -599,7 +599,7 @@ Public Class bITaxPattern
         Try
             Return objData.CheckDuplicatePattern(ITaxNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckDuplicate", g_modName)
+            Throw LANVOVEXError(ex, "CheckDuplicate", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -858,7 +858,7 @@ Public Class bITaxPattern
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", g_modName)
+            Throw LANVOVEXError(ex, "RecordChanges", g_modName)
         Finally
             ' objRegs and objHist are both cleared. The batch number stays in iBatchID for the
             ' next call.

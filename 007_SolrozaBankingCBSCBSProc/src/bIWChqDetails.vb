@@ -461,7 +461,7 @@ Public Class bIWChqDetails
             ImportedDate = rsMain.Rows(0).Item("ImportedDate")
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -517,7 +517,7 @@ Public Class bIWChqDetails
             dr.Item("ImportedDate") = mvarImportedDate
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -545,7 +545,7 @@ Public Class bIWChqDetails
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             objAcc = Nothing
             dData = Nothing
@@ -576,7 +576,7 @@ Public Class bIWChqDetails
             ' NULL then come back as 0 or "", matching a fresh load.
             If InsertUpdateRecord Then FillProperties()
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             dData = Nothing
         End Try
@@ -611,7 +611,7 @@ Public Class bIWChqDetails
                 PassReject = Me.InsertUpdateRecord(EnumClass.DataUpdateEnum.Autherised)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -626,7 +626,7 @@ Public Class bIWChqDetails
             rs = dData.GetListForBranch(pBranchID)
             GetListForBranch = rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForBranch", g_modName)
+            Throw LANVOVEXError(ex, "GetListForBranch", g_modName)
         Finally
             ' Clearing rs here does not affect the result, which already holds the table
             ' reference.
@@ -647,7 +647,7 @@ Public Class bIWChqDetails
         Try
             MarkRecdByBranch = dData.MarkRecdByBranch(pBranchCode, pMarkOpr, pMarkDate, pTrnDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkRecdByBranch", g_modName)
+            Throw LANVOVEXError(ex, "MarkRecdByBranch", g_modName)
         Finally
             dData = Nothing
         End Try
@@ -665,7 +665,7 @@ Public Class bIWChqDetails
             rs = dData.GetListForAuthoriseByBranch(pBranchID, pTrnDate)
             GetListForAuthoriseByBranch = rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthoriseByBranch", g_modName)
+            Throw LANVOVEXError(ex, "GetListForAuthoriseByBranch", g_modName)
         Finally
             rs = Nothing
             dData = Nothing

@@ -78,7 +78,7 @@ Public Class bIWChqImage
             FillImageFromRS(mvarFrontSide, 1)
             FillImageFromRS(mvarBackSide, 2)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
     Private Sub FillRs()
@@ -95,7 +95,7 @@ Public Class bIWChqImage
             FillRsWithImages(mvarBackSide, 2)
             Exit Sub
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -109,12 +109,12 @@ Public Class bIWChqImage
             dbRecord = New dIWChqImage
             rsMain = dbRecord.GetRecord(pAuto, pTrnDate, pBranchCode, Nothing)
             ' False is returned only when no row matches, and the properties then keep their
-            ' earlier values. Errors are rethrown through VSTLError rather than returned as False.
+            ' earlier values. Errors are rethrown through LANVOVEXError rather than returned as False.
             If rsMain.Rows.Count = 0 Then Exit Function
             FillProperties()
             GetRecord = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             dbRecord = Nothing
         End Try
@@ -143,7 +143,7 @@ Public Class bIWChqImage
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             dbRecord = Nothing
         End Try
@@ -173,7 +173,7 @@ Public Class bIWChqImage
             Loop
             Exit Sub
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRsWithImages", g_modName)
+            Throw LANVOVEXError(ex, "FillRsWithImages", g_modName)
         Finally
             tmpImage = Nothing
         End Try
@@ -217,7 +217,7 @@ Public Class bIWChqImage
             Loop
             Exit Sub
         Catch ex As Exception
-            Throw VSTLError(ex, "FillValuesFromRS", g_modName)
+            Throw LANVOVEXError(ex, "FillValuesFromRS", g_modName)
         Finally
             tmpImage = Nothing
         End Try

@@ -178,7 +178,7 @@ Public Class bInActiveAccountHistory
             ServiceTaxVoucherInfo = CStr(IIf(IsDBNull(rsMain.Rows(0).Item("ServiceTaxVoucherInfo")), "", rsMain.Rows(0).Item("ServiceTaxVoucherInfo")))
             SysCalcInActiveCharges = CDec(IIf(IsDBNull(rsMain.Rows(0).Item("SysCalcInActiveCharges")), 0, rsMain.Rows(0).Item("SysCalcInActiveCharges")))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
 
     End Sub
@@ -206,7 +206,7 @@ Public Class bInActiveAccountHistory
             dr("ServiceTaxVoucherInfo") = IIf(String.IsNullOrEmpty(ServiceTaxVoucherInfo), DBNull.Value, ServiceTaxVoucherInfo)
             dr("SysCalcInActiveCharges") = IIf(SysCalcInActiveCharges = 0, DBNull.Value, SysCalcInActiveCharges)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
     ''' <summary>
@@ -228,7 +228,7 @@ Public Class bInActiveAccountHistory
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             objiCBS = Nothing
             objbAccount = Nothing
@@ -260,7 +260,7 @@ Public Class bInActiveAccountHistory
                 InsertUpdateRecord = UpdateAccountsStatus()
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
     Public Function GetListForReversalAuthorisation(ByVal lgBranchId As Integer) As DataTable
@@ -271,7 +271,7 @@ Public Class bInActiveAccountHistory
             Rs = objiCBS.GetListForReversalAuthorisation(lgBranchId)
             GetListForReversalAuthorisation = Rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForReversalAuthorisation", g_modName)
+            Throw LANVOVEXError(ex, "GetListForReversalAuthorisation", g_modName)
         Finally
             objiCBS = Nothing
             Rs = Nothing
@@ -283,7 +283,7 @@ Public Class bInActiveAccountHistory
             objiCBS = New dInActiveAccountHistory
             GetListForAuthorisation = objiCBS.GetListForAuthorisation(lgBranchId, pSpr)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthorisation", g_modName)
+            Throw LANVOVEXError(ex, "GetListForAuthorisation", g_modName)
         Finally
             objiCBS = Nothing
         End Try
@@ -369,7 +369,7 @@ Public Class bInActiveAccountHistory
             End If
             PassReject = lblnReturn
         Catch ex As Exception
-            Throw VSTLError(ex, "PassReject", g_modName)
+            Throw LANVOVEXError(ex, "PassReject", g_modName)
         Finally
             rsAcc = Nothing
             objldacref = Nothing
@@ -395,7 +395,7 @@ Public Class bInActiveAccountHistory
                 UpdateAccountsStatus = objDacRef.InsertUpdateRecord(rsAcc)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateAccountsStatus", g_modName)
+            Throw LANVOVEXError(ex, "UpdateAccountsStatus", g_modName)
         Finally
             rsAcc = Nothing
             objDacRef = Nothing
@@ -460,7 +460,7 @@ Public Class bInActiveAccountHistory
                 End With
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateInActiveChargesEntries", g_modName)
+            Throw LANVOVEXError(ex, "GenerateInActiveChargesEntries", g_modName)
         Finally
             objTransB = Nothing
             objChargeB = Nothing
@@ -476,7 +476,7 @@ Public Class bInActiveAccountHistory
             objChargeB = New bChargeCalc
             getInActiveCharges = CDec(objChargeB.GetRunTimeChgForPatternSubPattern(Acno, ChargesEnum.InActiveAccounts, InActivePattern, InActiveSubPattern, poutPLAcno, 0, 0, BranchCode, True, False, 0D, 0D, "", "", 0D, False, 0, 0D))
         Catch ex As Exception
-            Throw VSTLError(ex, "getInActiveCharges", g_modName)
+            Throw LANVOVEXError(ex, "getInActiveCharges", g_modName)
         Finally
             objChargeB = Nothing
         End Try
@@ -521,7 +521,7 @@ Public Class bInActiveAccountHistory
                 CalcInActiveChg = CDec(getInActiveCharges(0.0))
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -535,7 +535,7 @@ Public Class bInActiveAccountHistory
             dtAsOn = FetchWorkingDate(BranchCode)
             entryAlreadyExists = objBankAcc.CheckEntryExistsofTheAccount(Acno, dtAsOn)
         Catch ex As Exception
-            Throw VSTLError(ex, "entryAlreadyExists", g_modName)
+            Throw LANVOVEXError(ex, "entryAlreadyExists", g_modName)
         Finally
             objBankAcc = Nothing
         End Try
@@ -547,7 +547,7 @@ Public Class bInActiveAccountHistory
             Rs = objInActive.GetListForReversal(pBranchId)
             GetListForReversal = Rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForReversal", g_modName)
+            Throw LANVOVEXError(ex, "GetListForReversal", g_modName)
         Finally
             objInActive = Nothing
             Rs = Nothing
@@ -576,7 +576,7 @@ Public Class bInActiveAccountHistory
                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0171") & "|"
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidAccount", g_modName)
+            Throw LANVOVEXError(ex, "IsValidAccount", g_modName)
         Finally
             objAccount = Nothing
         End Try
@@ -598,7 +598,7 @@ Public Class bInActiveAccountHistory
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkForReversal", g_modName)
+            Throw LANVOVEXError(ex, "MarkForReversal", g_modName)
         Finally
             obj = Nothing
             Rs = Nothing

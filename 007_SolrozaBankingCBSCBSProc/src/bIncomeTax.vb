@@ -81,7 +81,7 @@ Public Class bIncomeTax
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
     Private Sub FillRs()
@@ -100,7 +100,7 @@ Public Class bIncomeTax
             dr.Item("Member") = IIf(Member = 0, 0, Member)
             dr.Item("FormType") = IIf(FormType = 0, 0, FormType)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
     Public Function GetRecord(ByVal TaxCode As Short) As Boolean
@@ -117,7 +117,7 @@ Public Class bIncomeTax
 
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
         End Try
     End Function
@@ -143,7 +143,7 @@ Public Class bIncomeTax
             InsertUpdateRecord = datIncomeTax.InsertUpdateRecord(rsMain)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
     Public Function GetList(Optional ByVal pFormType As Short = 0) As DataTable
@@ -151,7 +151,7 @@ Public Class bIncomeTax
             Dim datIncomeTax As New CBSData.dIncomeTax
             GetList = datIncomeTax.GetList(pFormType)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -164,7 +164,7 @@ Public Class bIncomeTax
         Try
             GetCorrectionBatchID = busRunningNumbers.NextNumber(RunningNumbersEnum.LocalCorrectionNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCorrectionBatchId", g_modName)
+            Throw LANVOVEXError(ex, "GetCorrectionBatchId", g_modName)
         End Try
     End Function
     Private Sub RecordChanges()
@@ -258,7 +258,7 @@ Public Class bIncomeTax
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", g_modName)
+            Throw LANVOVEXError(ex, "RecordChanges", g_modName)
         End Try
 
 

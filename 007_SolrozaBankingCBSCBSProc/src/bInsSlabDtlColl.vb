@@ -49,7 +49,7 @@ Public Class bInsSlabDtlColl
             Next i
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             ObjDInsuranceSlab = Nothing
             ObjInsuranceSlab = Nothing
@@ -65,7 +65,7 @@ Public Class bInsSlabDtlColl
                 Return mcolInsuranceSlabDtl.Item(Index)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "Item", g_modName)
+            Throw LANVOVEXError(ex, "Item", g_modName)
         End Try
     End Function
     Public Function Delete(ByVal Index As Short) As Boolean
@@ -73,7 +73,7 @@ Public Class bInsSlabDtlColl
             mcolInsuranceSlabDtl.Remove(Index)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "Delete", g_modName)
+            Throw LANVOVEXError(ex, "Delete", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -87,7 +87,7 @@ Public Class bInsSlabDtlColl
             mcolInsuranceSlabDtl.Add(InsSlabDtlObj, CStr(Index))
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "Add", g_modName)
+            Throw LANVOVEXError(ex, "Add", g_modName)
         End Try
     End Function
     Public Function NewEnum() As Object
@@ -107,7 +107,7 @@ Public Class bInsSlabDtlColl
                 Next i
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveContents", g_modName)
+            Throw LANVOVEXError(ex, "RemoveContents", g_modName)
         End Try
     End Sub
     Public Function NewInsuranceDtlInit()
@@ -116,7 +116,7 @@ Public Class bInsSlabDtlColl
 
             Return Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "NewInsuranceDtlInit", g_modName)
+            Throw LANVOVEXError(ex, "NewInsuranceDtlInit", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -140,7 +140,7 @@ Public Class bInsSlabDtlColl
                 End If
             Next i
         Catch ex As Exception
-            Throw VSTLError(ex, "FillCollection", g_modName)
+            Throw LANVOVEXError(ex, "FillCollection", g_modName)
         End Try
     End Sub
 
@@ -161,7 +161,7 @@ Public Class bInsSlabDtlColl
             GetRecords = strList
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecords", g_modName)
+            Throw LANVOVEXError(ex, "GetRecords", g_modName)
         Finally
             ObjInsurance = Nothing
             rsTranche = Nothing

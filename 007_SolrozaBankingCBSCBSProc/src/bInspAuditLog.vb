@@ -146,7 +146,7 @@ Public Class bInspAuditLog
                     Entrydate = GetDateForDB(.Item("Entrydate"))
 
                 Catch ex As Exception
-                    Throw VSTLError(ex, "FillProperties", gModuleName)
+                    Throw LANVOVEXError(ex, "FillProperties", gModuleName)
                 End Try
             End With
         End If
@@ -171,7 +171,7 @@ Public Class bInspAuditLog
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -188,7 +188,7 @@ Public Class bInspAuditLog
             FillProperties()
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -213,7 +213,7 @@ Public Class bInspAuditLog
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -225,7 +225,7 @@ Public Class bInspAuditLog
         Try
             rsList = ObjData.GetList(mInspAuto, mOrderAsc)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
         Return rsList
     End Function

@@ -144,7 +144,7 @@ Public Class bInspectionAllocation
     ''' <summary>
     ''' Reads only the first row, and leaves the properties unchanged when rsMain is Nothing.
     ''' NULL numbers become 0 and a NULL Remarks becomes an empty string. A stored status or
-    ''' AuditType outside the Short range raises an overflow that is rethrown through VSTLError.
+    ''' AuditType outside the Short range raises an overflow that is rethrown through LANVOVEXError.
     ''' </summary>
     Private Sub FillProperties()
         If Not rsMain Is Nothing Then
@@ -164,7 +164,7 @@ Public Class bInspectionAllocation
                     AuditStartDate = GetDateForDB(.Item("AuditStartDate"))
                     AuditType = IIf(IsDBNull(.Item("AuditType")), 0, .Item("AuditType"))
                 Catch ex As Exception
-                    Throw VSTLError(ex, "FillProperties", gModuleName)
+                    Throw LANVOVEXError(ex, "FillProperties", gModuleName)
                 End Try
             End With
         End If
@@ -193,12 +193,12 @@ Public Class bInspectionAllocation
                 .Item("AuditType") = AuditType
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     ''' <summary>
     ''' Returns False and sets strError when the data layer gives Nothing or no rows. Any other
-    ''' failure is rethrown through VSTLError with the method and module names.
+    ''' failure is rethrown through LANVOVEXError with the method and module names.
     ''' </summary>
     Public Function GetRecord(ByVal pAuto As Integer) As Boolean
         Try
@@ -210,14 +210,14 @@ Public Class bInspectionAllocation
             FillProperties()
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
     ''' Insert mode reloads rsMain from the data layer before filling it. Update mode writes
     ''' into the row that the last successful GetRecord left in rsMain. If no record was ever
     ''' loaded, the empty table created above has no Rows(0), so FillRs fails and the error is
-    ''' rethrown through VSTLError.
+    ''' rethrown through LANVOVEXError.
     ''' </summary>
     Public Function InsertUpdateRecord(ByVal UpDateMode As DataUpdateEnum) As Boolean
         Dim bResult As Boolean
@@ -240,7 +240,7 @@ Public Class bInspectionAllocation
             ' layer left in the row rather than what the caller set.
             If bResult = True Then FillProperties()
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
         Return bResult
     End Function
@@ -249,7 +249,7 @@ Public Class bInspectionAllocation
         Try
             Rslist = ObjData.GetList()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
         Return Rslist
     End Function

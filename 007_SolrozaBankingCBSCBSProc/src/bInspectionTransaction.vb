@@ -10,7 +10,7 @@ Public Class bInspectionTransaction
     Inherits BusinessCommon
 
     ''' <summary>
-    ''' Passed to VSTLError with the method name so that wrapped exceptions show where they came
+    ''' Passed to LANVOVEXError with the method name so that wrapped exceptions show where they came
     ''' from.
     ''' </summary>
     Private Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bInspectionTransaction"
@@ -394,7 +394,7 @@ Public Class bInspectionTransaction
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
 
         End Try
 
@@ -439,7 +439,7 @@ Public Class bInspectionTransaction
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
 
         End Try
 
@@ -467,7 +467,7 @@ Public Class bInspectionTransaction
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -506,7 +506,7 @@ Public Class bInspectionTransaction
             InsertUpdateRecord = blnReturn
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -524,7 +524,7 @@ Public Class bInspectionTransaction
             GetListForAuthorisation = lrsList
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthorisation", g_modName)
+            Throw LANVOVEXError(ex, "GetListForAuthorisation", g_modName)
         Finally
             objData = Nothing
 
@@ -564,7 +564,7 @@ Public Class bInspectionTransaction
             PassReject = blnReturn
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PassReject", g_modName)
+            Throw LANVOVEXError(ex, "PassReject", g_modName)
         End Try
     End Function
 
@@ -577,7 +577,7 @@ Public Class bInspectionTransaction
             Dim objdataInspTran As New CBSData.dInspectionTransaction
             objdataInspTran.DeleteExistingInspTrn(mWorkingdate, mAcno, mLimitNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteExistingInspTrn", g_modName)
+            Throw LANVOVEXError(ex, "DeleteExistingInspTrn", g_modName)
         End Try
     End Sub
     Public Function GetInspectionStatus(ByVal mWorkingdate As Object, ByVal pAcNo As Double) As Boolean
@@ -585,7 +585,7 @@ Public Class bInspectionTransaction
             Dim objdataInspTran As New CBSData.dInspectionTransaction
             Return objdataInspTran.GetInspectionStatus(mWorkingdate, pAcNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetInspectionStatus", g_modName)
+            Throw LANVOVEXError(ex, "GetInspectionStatus", g_modName)
         End Try
     End Function
 
@@ -594,7 +594,7 @@ Public Class bInspectionTransaction
             Dim objdataInspTran As New CBSData.dInspectionTransaction
             Return objdataInspTran.CheckValuationDateExpire(mWorkingdate, pAcNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckValuationDateExpire", g_modName)
+            Throw LANVOVEXError(ex, "CheckValuationDateExpire", g_modName)
         End Try
     End Function
 End Class

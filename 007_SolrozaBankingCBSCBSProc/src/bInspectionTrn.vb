@@ -12,7 +12,7 @@ Public Class bInspectionTrn
     Inherits BusinessCommon
 
     ''' <summary>
-    ''' Passed to VSTLError so that wrapped exceptions name this class as their source.
+    ''' Passed to LANVOVEXError so that wrapped exceptions name this class as their source.
     ''' </summary>
     Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bInspectionTrn"
 
@@ -228,7 +228,7 @@ Public Class bInspectionTrn
         Dim rsRow As DataRow
         If Not rsMain Is Nothing Then
             ' This lookup sits outside the Try, so a table with no rows fails here without being
-            ' wrapped by VSTLError.
+            ' wrapped by LANVOVEXError.
             rsRow = rsMain.Rows(0)
             With rsRow
                 Try
@@ -250,7 +250,7 @@ Public Class bInspectionTrn
                     Nature = IIf(IsDBNull(.Item("Nature")), 0, .Item("Nature"))
 
                 Catch ex As Exception
-                    Throw VSTLError(ex, "FillProperties", gModuleName)
+                    Throw LANVOVEXError(ex, "FillProperties", gModuleName)
                 End Try
             End With
         End If
@@ -285,7 +285,7 @@ Public Class bInspectionTrn
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -303,7 +303,7 @@ Public Class bInspectionTrn
             FillProperties()
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -335,7 +335,7 @@ Public Class bInspectionTrn
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -348,7 +348,7 @@ Public Class bInspectionTrn
         Try
             rsList = ObjData.GetList(mInspAuto)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
         Return rsList
     End Function

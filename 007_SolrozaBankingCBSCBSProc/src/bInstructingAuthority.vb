@@ -64,7 +64,7 @@ Public Class bInstructingAuthority
                 Return (True)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
         End Try
     End Function
@@ -107,7 +107,7 @@ Public Class bInstructingAuthority
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -117,7 +117,7 @@ Public Class bInstructingAuthority
             dIF = New Solroza.Banking.CBS.CBSData.dInstructingAuthority
             GetList = dIF.GetList
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             dIF = Nothing
         End Try
@@ -129,7 +129,7 @@ Public Class bInstructingAuthority
             dIF = New Solroza.Banking.CBS.CBSData.dInstructingAuthority
             GetBlackListedCutomers = dIF.GetBlackListedCutomers(pInstrAuthoId)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCustDetailsByGroupID", gModuleName)
+            Throw LANVOVEXError(ex, "GetCustDetailsByGroupID", gModuleName)
         Finally
             dIF = Nothing
         End Try
@@ -141,7 +141,7 @@ Public Class bInstructingAuthority
             dIF = New Solroza.Banking.CBS.CBSData.dInstructingAuthority
             Return dIF.GetNextCode
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextCode", gModuleName)
+            Throw LANVOVEXError(ex, "GetNextCode", gModuleName)
         Finally
             dIF = Nothing
         End Try
@@ -153,7 +153,7 @@ Public Class bInstructingAuthority
             dIF = New Solroza.Banking.CBS.CBSData.dInstructingAuthority
             Return dIF.DeleteInstrAuthority(pCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteInstrAuthority", gModuleName)
+            Throw LANVOVEXError(ex, "DeleteInstrAuthority", gModuleName)
         Finally
             dIF = Nothing
         End Try
@@ -171,7 +171,7 @@ Public Class bInstructingAuthority
             End With
         Catch ex As Exception
 
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
     End Sub
 

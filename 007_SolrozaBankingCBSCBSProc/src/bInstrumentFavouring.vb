@@ -94,7 +94,7 @@ Public Class bInstrumentFavouring
                 OperatorID = IIf(IsDBNull(.Item("Operator")), 0, .Item("Operator"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -113,7 +113,7 @@ Public Class bInstrumentFavouring
                 .Item("Operator") = OperatorID
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -130,7 +130,7 @@ Public Class bInstrumentFavouring
                 GetRecord = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             dIF = Nothing
         End Try
@@ -160,7 +160,7 @@ Public Class bInstrumentFavouring
             InsertUpdateRecord = dIF.InsertUpdateRecord(rsMain)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             dIF = Nothing
         End Try
@@ -172,7 +172,7 @@ Public Class bInstrumentFavouring
         Try
             GetList = dIF.GetList(BranchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         Finally
             dIF = Nothing
         End Try
@@ -182,7 +182,7 @@ Public Class bInstrumentFavouring
     ''' ErrorStr is cleared, then every failed check is appended with each message ended by "|", so
     ''' callers can split the list. For example, a blank Favouring with BranchCode 0 gives two
     ''' messages and a trailing "|". A Favouring of Nothing raises on Trim and comes back wrapped by
-    ''' VSTLError.
+    ''' LANVOVEXError.
     ''' </summary>
     Public Function IsValid() As Boolean
         IsValid = False
@@ -203,7 +203,7 @@ Public Class bInstrumentFavouring
             End If
             IsValid = True
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
         End Try
     End Function
 

@@ -128,7 +128,7 @@ Public Class bInsuranceAcMapping : Inherits BusinessCommon
             End If
             dInsuranceAcMapping = Nothing
         Catch exc As Exception
-            Throw VSTLError(exc, "GetRecord", gModuleName)
+            Throw LANVOVEXError(exc, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -156,7 +156,7 @@ Public Class bInsuranceAcMapping : Inherits BusinessCommon
             InsertUpdateRecord = dInsuranceAcMapping.InsertUpdateRecord(rsMain)
             dInsuranceAcMapping = Nothing
         Catch exc As Exception
-            Throw VSTLError(exc, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(exc, "InsertUpdateRecord", gModuleName)
         Finally
             dInsuranceAcMapping = Nothing
         End Try
@@ -235,7 +235,7 @@ Public Class bInsuranceAcMapping : Inherits BusinessCommon
             End If
 
         Catch exc As Exception
-            Throw VSTLError(exc, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(exc, "RecordChanges", gModuleName)
         End Try
     End Sub
 
@@ -251,7 +251,7 @@ Public Class bInsuranceAcMapping : Inherits BusinessCommon
             GetList = rsGetList
 
         Catch exc As Exception
-            Throw VSTLError(exc, "GetList", gModuleName)
+            Throw LANVOVEXError(exc, "GetList", gModuleName)
         Finally
             dInsuranceAcMapping = Nothing
             rsGetList = Nothing
@@ -268,7 +268,7 @@ Public Class bInsuranceAcMapping : Inherits BusinessCommon
             dInsuranceAcMapping = New dInsuranceAcMapping
             DeleteRecord = dInsuranceAcMapping.DeleteRecord(Auto_Renamed)
         Catch exc As Exception
-            Throw VSTLError(exc, "DeleteRecord", gModuleName)
+            Throw LANVOVEXError(exc, "DeleteRecord", gModuleName)
         Finally
             dInsuranceAcMapping = Nothing
         End Try
@@ -288,7 +288,7 @@ Public Class bInsuranceAcMapping : Inherits BusinessCommon
                 GetRecordNew = True
             End If
         Catch exc As Exception
-            Throw VSTLError(exc, "GetRecordNew", gModuleName)
+            Throw LANVOVEXError(exc, "GetRecordNew", gModuleName)
         Finally
             dInsuranceAcMapping = Nothing
         End Try

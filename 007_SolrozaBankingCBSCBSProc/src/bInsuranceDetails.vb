@@ -2,7 +2,7 @@ Imports Solroza.Banking.CBS.Enums.EnumClass
 Imports Solroza.Banking.CBS.CBSData
 Partial Public Class bInsuranceDetails : Inherits BusinessCommon
     ''' <summary>
-    ''' Error tag passed to VSTLError, so that exceptions from every method are rethrown with this
+    ''' Error tag passed to LANVOVEXError, so that exceptions from every method are rethrown with this
     ''' class and the failing procedure named.
     ''' </summary>
     Private Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bInsuranceDetails"
@@ -340,7 +340,7 @@ Partial Public Class bInsuranceDetails : Inherits BusinessCommon
             OldSrNo = IIf(IsDBNull(rsMain.Rows(0).Item("OldSrNo")), 0, rsMain.Rows(0).Item("OldSrNo"))
             OldPolicyNo = IIf(IsDBNull(rsMain.Rows(0).Item("OldPolicyNo")), "", rsMain.Rows(0).Item("OldPolicyNo"))
         Catch ex As Exception
-            Throw VSTLError(ex, C_Proc, g_modName)
+            Throw LANVOVEXError(ex, C_Proc, g_modName)
         End Try
     End Sub
 
@@ -382,7 +382,7 @@ Partial Public Class bInsuranceDetails : Inherits BusinessCommon
             dr.Item("OldSrNo") = OldSrNo
             dr.Item("OldPolicyNo") = OldPolicyNo
         Catch ex As Exception
-            Throw VSTLError(ex, C_Proc, g_modName)
+            Throw LANVOVEXError(ex, C_Proc, g_modName)
         End Try
     End Sub
 
@@ -410,7 +410,7 @@ Partial Public Class bInsuranceDetails : Inherits BusinessCommon
                 InsSlabDetailsList = GetInsSlabDetailsList(0, 0, 0, 0)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, C_Proc, g_modName)
+            Throw LANVOVEXError(ex, C_Proc, g_modName)
         Finally
             obj = Nothing
         End Try
@@ -447,7 +447,7 @@ Partial Public Class bInsuranceDetails : Inherits BusinessCommon
             FillRs()
             Return obj.InsertUpdateRecord(rsMain)
         Catch ex As Exception
-            Throw VSTLError(ex, C_Proc, g_modName)
+            Throw LANVOVEXError(ex, C_Proc, g_modName)
         Finally
             obj = Nothing
         End Try
@@ -465,7 +465,7 @@ Partial Public Class bInsuranceDetails : Inherits BusinessCommon
             obj = New bInsuranceSlabDetails
             Return obj.GetListForDisplay(pAcNo, pLimitNumber, pSecurityCode, pSecuritySrNo)
         Catch ex As Exception
-            Throw VSTLError(ex, C_Proc, g_modName)
+            Throw LANVOVEXError(ex, C_Proc, g_modName)
         Finally
             obj = Nothing
         End Try
@@ -481,7 +481,7 @@ Partial Public Class bInsuranceDetails : Inherits BusinessCommon
             Dim obj As New dInsuranceDetails
             Return obj.GetInsuranceList(pAcno, pLimitNumber, pSecurityCode)
         Catch ex As Exception
-            Throw VSTLError(ex, C_Proc, g_modName)
+            Throw LANVOVEXError(ex, C_Proc, g_modName)
         End Try
     End Function
 
@@ -584,7 +584,7 @@ Partial Public Class bInsuranceDetails : Inherits BusinessCommon
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, C_Proc, g_modName)
+            Throw LANVOVEXError(ex, C_Proc, g_modName)
         Finally
             obj = Nothing
             mobj = Nothing

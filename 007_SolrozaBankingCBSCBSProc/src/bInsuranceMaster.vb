@@ -10,7 +10,7 @@ Public Class bInsuranceMaster
     Inherits BusinessCommon
 
     ''' <summary>
-    ''' Module name passed to VSTLError with each wrapped error.
+    ''' Module name passed to LANVOVEXError with each wrapped error.
     ''' </summary>
     Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bInsuranceMaster"
 
@@ -428,7 +428,7 @@ Public Class bInsuranceMaster
             ' Only Rows(0) is read, so the table must hold at least one row. GetRecord checks this
             ' before calling. IIf evaluates both branches, so each column is read even when NULL.
             ' With Option Strict Off, the value is converted to the property type at run time, and
-            ' a value out of Short or Integer range raises an error that VSTLError wraps.
+            ' a value out of Short or Integer range raises an error that LANVOVEXError wraps.
             BranchCode = IIf(IsDBNull(rsMain.Rows(0)("BranchCode")) = True, 0, rsMain.Rows(0)("BranchCode"))
             Acno = IIf(IsDBNull(rsMain.Rows(0)("Acno")) = True, 0, rsMain.Rows(0)("Acno"))
             ' Column LimitNo fills LimitNumber.
@@ -454,7 +454,7 @@ Public Class bInsuranceMaster
             CustNo = IIf(IsDBNull(rsMain.Rows(0)("CustNo")) = True, 0, rsMain.Rows(0)("CustNo"))
             CustSecLineNo = IIf(IsDBNull(rsMain.Rows(0)("CustSecLineNo")) = True, 0, rsMain.Rows(0)("CustSecLineNo"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
 
         End Try
     End Sub
@@ -501,7 +501,7 @@ Public Class bInsuranceMaster
             dr("CustSecLineNo") = CustSecLineNo
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -622,7 +622,7 @@ Public Class bInsuranceMaster
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
 
         Finally
             MyData = Nothing
@@ -665,7 +665,7 @@ Public Class bInsuranceMaster
             Else
                 If IsNothing(blnCstSecurityLine) Then
                     ' If this lookup returns no rows, FillRs fails at Rows(0) and the error is
-                    ' raised through VSTLError.
+                    ' raised through LANVOVEXError.
                     rsMain = MyData.GetRecord(Acno, LimitNumber, SecuritySrNo, IsDummy, , , , IsforDeposit)
                 Else
 
@@ -684,7 +684,7 @@ Public Class bInsuranceMaster
             Return result
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
 
         Finally
             MyData = Nothing
@@ -704,7 +704,7 @@ Public Class bInsuranceMaster
             ' is the reverse of this method's own parameter order.
             Pass = MyData.Pass(AuthoId, iBranchId, Acno, lgCstSecLineNo, iLmtNo, iSpr)
         Catch ex As Exception
-            Throw VSTLError(ex, "Pass", g_modName)
+            Throw LANVOVEXError(ex, "Pass", g_modName)
 
         Finally
             MyData = Nothing
@@ -721,7 +721,7 @@ Public Class bInsuranceMaster
 
             Reject = MyData.Reject(AuthoId, iBranchId, Acno, iLmtNo, iSpr)
         Catch ex As Exception
-            Throw VSTLError(ex, "Reject", g_modName)
+            Throw LANVOVEXError(ex, "Reject", g_modName)
 
         Finally
             MyData = Nothing

@@ -603,7 +603,7 @@ Public Class bInsurancePremiumRequest
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, strFunction, g_modName)
+            Throw LANVOVEXError(ex, strFunction, g_modName)
         End Try
     End Sub
     ''' <summary>
@@ -662,7 +662,7 @@ Public Class bInsurancePremiumRequest
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, strFunction, g_modName)
+            Throw LANVOVEXError(ex, strFunction, g_modName)
         End Try
     End Sub
     ''' <summary>
@@ -690,7 +690,7 @@ Public Class bInsurancePremiumRequest
             End If
             objGetRec = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, strFunction, g_modName)
+            Throw LANVOVEXError(ex, strFunction, g_modName)
         End Try
 
     End Function
@@ -716,7 +716,7 @@ Public Class bInsurancePremiumRequest
             End If
             objGetRec = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, strFunction, g_modName)
+            Throw LANVOVEXError(ex, strFunction, g_modName)
         End Try
 
     End Function
@@ -753,7 +753,7 @@ Public Class bInsurancePremiumRequest
             objInUpSec = Nothing
             InsertUpdateRecord = blnRetVal
         Catch ex As Exception
-            Throw VSTLError(ex, strFunction, g_modName)
+            Throw LANVOVEXError(ex, strFunction, g_modName)
         End Try
     End Function
     ''' <summary>
@@ -766,7 +766,7 @@ Public Class bInsurancePremiumRequest
             objInsurancePremiumRequestdata = New dInsurancePremiumRequest
             getListOfInsurancePremiumReceived = objInsurancePremiumRequestdata.getListOfInsurancePremiumReceived(dtRecDate)
         Catch ex As Exception
-            Throw VSTLError(ex, strFunction, g_modName)
+            Throw LANVOVEXError(ex, strFunction, g_modName)
         End Try
     End Function
     ''' <summary>
@@ -865,7 +865,7 @@ Public Class bInsurancePremiumRequest
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, strFunction, g_modName)
+            Throw LANVOVEXError(ex, strFunction, g_modName)
         Finally
             objInsuranceData = Nothing
             objinsurancecontrol = Nothing
@@ -1136,7 +1136,7 @@ Public Class bInsurancePremiumRequest
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, strFunction, g_modName)
+            Throw LANVOVEXError(ex, strFunction, g_modName)
         End Try
     End Function
     ''' <summary>
@@ -1173,7 +1173,7 @@ Public Class bInsurancePremiumRequest
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, strFunction, g_modName)
+            Throw LANVOVEXError(ex, strFunction, g_modName)
         End Try
     End Function
 End Class

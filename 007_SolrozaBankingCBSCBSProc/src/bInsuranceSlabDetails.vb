@@ -238,7 +238,7 @@ Public Class bInsuranceSlabDetails
             Operator_Renamed = IIf(IsDBNull(rsMain.Rows(0).Item("Operator")), 0, rsMain.Rows(0).Item("Operator"))
             Supervisor = IIf(IsDBNull(rsMain.Rows(0).Item("Supervisor")), 0, rsMain.Rows(0).Item("Supervisor"))
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "FillProperties", g_modName)
+            Throw basGen.LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -277,7 +277,7 @@ Public Class bInsuranceSlabDetails
 
             dr.Item("SerialNo") = IIf(SerialNo = 0, 0, SerialNo)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "FillRs", g_modName)
+            Throw basGen.LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -298,7 +298,7 @@ Public Class bInsuranceSlabDetails
                 Return False
             End If
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetRecord", g_modName)
+            Throw basGen.LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             lObj = Nothing
         End Try
@@ -320,11 +320,11 @@ Public Class bInsuranceSlabDetails
             End If
             ' On the update path, FillRs overwrites Rows(0) of the table from the last
             ' GetRecord. If that GetRecord found no row, the table is empty, and Rows(0)
-            ' throws, reported through VSTLError as a FillRs error.
+            ' throws, reported through LANVOVEXError as a FillRs error.
             FillRs()
             Return lObj.InsertUpdateRecord(rsMain)
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw basGen.LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             lObj = Nothing
         End Try
@@ -332,7 +332,7 @@ Public Class bInsuranceSlabDetails
 
     ''' <summary>
     ''' Returns the slabs for one account, limit and security as a table. Errors are rethrown
-    ''' through VSTLError under this method's name.
+    ''' through LANVOVEXError under this method's name.
     ''' </summary>
     Public Function GetList(ByVal pAcNo As Double, ByVal pLimitNumber As Short, ByVal pSecurityCode As Short, ByVal pSecuritySrNo As Short) As DataTable
         Dim lObj As dInsuranceSlabDetails
@@ -342,7 +342,7 @@ Public Class bInsuranceSlabDetails
             lRs = lObj.GetList(pAcNo, pLimitNumber, pSecurityCode, pSecuritySrNo)
             Return lRs
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetList", g_modName)
+            Throw basGen.LANVOVEXError(ex, "GetList", g_modName)
         Finally
             lObj = Nothing
             ' Return has already taken the table, so clearing the local here does not affect
@@ -362,7 +362,7 @@ Public Class bInsuranceSlabDetails
             lRs = lObj.GetListForDisplay(pAcNo, pLimitNumber, pSecurityCode, pSecuritySrNo)
             Return lRs
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetListForDisplay", g_modName)
+            Throw basGen.LANVOVEXError(ex, "GetListForDisplay", g_modName)
         Finally
             lObj = Nothing
             lRs = Nothing

@@ -187,7 +187,7 @@ Public Class bInsuranceSlabDtl
 
 
         Catch exc As Exception
-            Throw VSTLError(exc, "FillProperties", g_modName)
+            Throw LANVOVEXError(exc, "FillProperties", g_modName)
         End Try
 
     End Sub
@@ -219,7 +219,7 @@ Public Class bInsuranceSlabDtl
             dr.Item("CustSecLineNo") = Me.CustSecLineNo
 
         Catch exc As Exception
-            Throw VSTLError(exc, "FillRs", g_modName)
+            Throw LANVOVEXError(exc, "FillRs", g_modName)
         End Try
 
     End Sub
@@ -258,7 +258,7 @@ Public Class bInsuranceSlabDtl
 
 
         Catch exc As Exception
-            Throw VSTLError(exc, "GetList", g_modName)
+            Throw LANVOVEXError(exc, "GetList", g_modName)
         End Try
 
     End Function
@@ -287,7 +287,7 @@ Public Class bInsuranceSlabDtl
             End If
 
         Catch exc As Exception
-            Throw VSTLError(exc, "GetRecord", g_modName)
+            Throw LANVOVEXError(exc, "GetRecord", g_modName)
         End Try
 
     End Function
@@ -353,7 +353,7 @@ Public Class bInsuranceSlabDtl
             Return bResult
 
         Catch exc As Exception
-            Throw VSTLError(exc, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(exc, "InsertUpdateRecord", g_modName)
         End Try
 
     End Function

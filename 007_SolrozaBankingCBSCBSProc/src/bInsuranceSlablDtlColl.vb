@@ -58,7 +58,7 @@ Partial Public Class bInsuranceSlablDtlColl
             End If
             Item = mcolInsuranceSlabDtl.Item(Index)
         Catch ex As Exception
-            Throw VSTLError(ex, "Item", g_modName)
+            Throw LANVOVEXError(ex, "Item", g_modName)
         End Try
     End Function
 
@@ -69,7 +69,7 @@ Partial Public Class bInsuranceSlablDtlColl
             mcolInsuranceSlabDtl.Remove(Index)
             Delete = True
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Function
 
@@ -96,7 +96,7 @@ Partial Public Class bInsuranceSlablDtlColl
             End If
             Add = True
         Catch ex As Exception
-            Throw VSTLError(ex, "Add", g_modName)
+            Throw LANVOVEXError(ex, "Add", g_modName)
         End Try
     End Function
 
@@ -140,7 +140,7 @@ Partial Public Class bInsuranceSlablDtlColl
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecords", g_modName)
+            Throw LANVOVEXError(ex, "GetRecords", g_modName)
         Finally
         End Try
     End Sub
@@ -206,7 +206,7 @@ Partial Public Class bInsuranceSlablDtlColl
             Next i
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillCollection", g_modName)
+            Throw LANVOVEXError(ex, "FillCollection", g_modName)
         End Try
     End Sub
 
@@ -222,7 +222,7 @@ Partial Public Class bInsuranceSlablDtlColl
                 Next i
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveContents", g_modName)
+            Throw LANVOVEXError(ex, "RemoveContents", g_modName)
         End Try
     End Sub
 
@@ -232,7 +232,7 @@ Partial Public Class bInsuranceSlablDtlColl
             ' is not changed by the next load.
             MyObjInsSlabDtl = New bInsuranceSlabDtl
         Catch ex As Exception
-            Throw VSTLError(ex, "NewInsuranceDtlInit", g_modName)
+            Throw LANVOVEXError(ex, "NewInsuranceDtlInit", g_modName)
         End Try
     End Function
 

@@ -74,7 +74,7 @@ Public Class bInsuranceType
                 mvarCompCode = IIf(IsDBNull(.Rows(0).Item("CompCode")), 0, .Rows(0).Item("CompCode"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -87,7 +87,7 @@ Public Class bInsuranceType
                 .Rows(0).Item("CompCode") = IIf(CompCode = 0, DBNull.Value, CompCode)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -110,7 +110,7 @@ Public Class bInsuranceType
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         Finally
             obj = Nothing
         End Try
@@ -139,7 +139,7 @@ Public Class bInsuranceType
             Call FillProperties()
             InsertUpdateRecord = res
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
         End Try
     End Function
@@ -150,7 +150,7 @@ Public Class bInsuranceType
             obj = New dInsuranceType
             GetList = obj.GetList(intCompCode, intListOpt)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             obj = Nothing
         End Try

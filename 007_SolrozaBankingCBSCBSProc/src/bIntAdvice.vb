@@ -11,7 +11,7 @@ Public Class bIntAdvice
     Inherits BusinessCommon
 
     ''' <summary>
-    ''' Passed to VSTLError with every wrapped exception to identify this module.
+    ''' Passed to LANVOVEXError with every wrapped exception to identify this module.
     ''' </summary>
     Private Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bIntAdvice"
 
@@ -232,7 +232,7 @@ Public Class bIntAdvice
         Catch ex As Exception
             ' Wraps the error with this method's name and the module name before rethrowing, so
             ' the caller never sees the bare exception.
-            Throw VSTLError(ex, "fGetCrPattern", g_modName)
+            Throw LANVOVEXError(ex, "fGetCrPattern", g_modName)
         Finally
             ' The table was already captured by Return before this runs, so clearing the local
             ' does not affect what the caller receives.
@@ -259,7 +259,7 @@ Public Class bIntAdvice
             End If
             Return lReturnValue
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetFLDSIQ", g_modName)
+            Throw LANVOVEXError(ex, "fGetFLDSIQ", g_modName)
         Finally
             lReturnValue = Nothing
         End Try
@@ -283,7 +283,7 @@ Public Class bIntAdvice
             Return lReturnValue
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetPLRPattern", g_modName)
+            Throw LANVOVEXError(ex, "fGetPLRPattern", g_modName)
         Finally
             lReturnValue = Nothing
         End Try
@@ -308,7 +308,7 @@ Public Class bIntAdvice
             Return lReturnValue
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetDrPattern", g_modName)
+            Throw LANVOVEXError(ex, "fGetDrPattern", g_modName)
 
         Finally
             lReturnValue = Nothing
@@ -334,7 +334,7 @@ Public Class bIntAdvice
             Return lReturnValue
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetPenalPattern", g_modName)
+            Throw LANVOVEXError(ex, "fGetPenalPattern", g_modName)
 
         Finally
             lReturnValue = Nothing
@@ -358,7 +358,7 @@ Public Class bIntAdvice
 
             Return lReturnValue
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetAgClPattern", g_modName)
+            Throw LANVOVEXError(ex, "fGetAgClPattern", g_modName)
 
         Finally
             lReturnValue = Nothing
@@ -383,7 +383,7 @@ Public Class bIntAdvice
             End If
             Return lReturnValue
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetIntDistribution", g_modName)
+            Throw LANVOVEXError(ex, "fGetIntDistribution", g_modName)
 
         Finally
             lReturnValue = Nothing
@@ -403,7 +403,7 @@ Public Class bIntAdvice
             fGetIntAppliedDetails = objDB.fGetIntAppliedDetails()
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetIntAppliedDetails", g_modName)
+            Throw LANVOVEXError(ex, "fGetIntAppliedDetails", g_modName)
 
         End Try
     End Function
@@ -431,7 +431,7 @@ Public Class bIntAdvice
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "fSetDBPara", g_modName)
+            Throw LANVOVEXError(ex, "fSetDBPara", g_modName)
         End Try
     End Function
 
@@ -460,7 +460,7 @@ Public Class bIntAdvice
             End If
             Return lReturnValue
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetCrPatternHist", g_modName)
+            Throw LANVOVEXError(ex, "fGetCrPatternHist", g_modName)
         Finally
             lReturnValue = Nothing
         End Try
@@ -482,7 +482,7 @@ Public Class bIntAdvice
             End If
             Return lReturnValue
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetFLDSIQPatternHist", g_modName)
+            Throw LANVOVEXError(ex, "fGetFLDSIQPatternHist", g_modName)
         Finally
             lReturnValue = Nothing
         End Try
@@ -511,7 +511,7 @@ Public Class bIntAdvice
             Return lReturnValue
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetPLRPatternHist", g_modName)
+            Throw LANVOVEXError(ex, "fGetPLRPatternHist", g_modName)
 
         Finally
             lReturnValue = Nothing
@@ -535,7 +535,7 @@ Public Class bIntAdvice
             End If
             Return lReturnValue
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetSBCAIntPaidDetails", g_modName)
+            Throw LANVOVEXError(ex, "fGetSBCAIntPaidDetails", g_modName)
         Finally
             lReturnValue = Nothing
         End Try
@@ -559,7 +559,7 @@ Public Class bIntAdvice
             End If
             Return lReturnValue
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetCCODLNIntPaidDetails", g_modName)
+            Throw LANVOVEXError(ex, "fGetCCODLNIntPaidDetails", g_modName)
         Finally
             lReturnValue = Nothing
         End Try
@@ -582,7 +582,7 @@ Public Class bIntAdvice
             End If
             Return lReturnValue
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetForwardInt", g_modName)
+            Throw LANVOVEXError(ex, "fGetForwardInt", g_modName)
         Finally
             lReturnValue = Nothing
         End Try
@@ -604,7 +604,7 @@ Public Class bIntAdvice
             End If
             Return lReturnValue
         Catch ex As Exception
-            Throw VSTLError(ex, "fBrAcTypeWiseSummary", g_modName)
+            Throw LANVOVEXError(ex, "fBrAcTypeWiseSummary", g_modName)
         Finally
             lReturnValue = Nothing
         End Try
@@ -628,7 +628,7 @@ Public Class bIntAdvice
             End If
             Return lReturnValue
         Catch ex As Exception
-            Throw VSTLError(ex, "fAcTypeBrWiseSummary", g_modName)
+            Throw LANVOVEXError(ex, "fAcTypeBrWiseSummary", g_modName)
         Finally
             lReturnValue = Nothing
         End Try
@@ -650,7 +650,7 @@ Public Class bIntAdvice
             End If
             Return lReturnValue
         Catch ex As Exception
-            Throw VSTLError(ex, "CrIntPaidDetails", g_modName)
+            Throw LANVOVEXError(ex, "CrIntPaidDetails", g_modName)
 
         Finally
             lReturnValue = Nothing
@@ -674,7 +674,7 @@ Public Class bIntAdvice
             End If
             Return lReturnValue
         Catch ex As Exception
-            Throw VSTLError(ex, "DrIntPaidDetails", g_modName)
+            Throw LANVOVEXError(ex, "DrIntPaidDetails", g_modName)
         Finally
             lReturnValue = Nothing
         End Try
@@ -690,7 +690,7 @@ Public Class bIntAdvice
         Try
             Return objDInstrument.GetDataForZeroInterest(pFromBranchCode, pToBranchCode, pFromDate, pToDate, pFromAcNo, pToAcNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDataForZeroInterest", g_modName)
+            Throw LANVOVEXError(ex, "GetDataForZeroInterest", g_modName)
         Finally
             objDInstrument = Nothing
         End Try
@@ -722,7 +722,7 @@ Public Class bIntAdvice
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetIntPayableAcList", g_modName)
+            Throw LANVOVEXError(ex, "GetIntPayableAcList", g_modName)
 
         Finally
             objDAccountType = Nothing
@@ -740,7 +740,7 @@ Public Class bIntAdvice
         Try
             Return objDepositMaster.GetDataForFDIntTallyRep(AddCloseDeposit, ConsiderOverDueDeposit, pFromAcType, pToAcType)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDataForFDIntTallyRep", g_modName)
+            Throw LANVOVEXError(ex, "GetDataForFDIntTallyRep", g_modName)
         Finally
             objDepositMaster = Nothing
         End Try
@@ -770,7 +770,7 @@ Public Class bIntAdvice
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetIntRecableAcList", g_modName)
+            Throw LANVOVEXError(ex, "GetIntRecableAcList", g_modName)
 
         Finally
             objDAccountType = Nothing
@@ -788,7 +788,7 @@ Public Class bIntAdvice
         Try
             Return objDTrnLoanDetails.GetDataForLoanIntTallyRep(AddCloseLoan, pFromAcType, pToAcType)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDataForLoanIntTallyRep", g_modName)
+            Throw LANVOVEXError(ex, "GetDataForLoanIntTallyRep", g_modName)
         Finally
             objDTrnLoanDetails = Nothing
         End Try
@@ -805,7 +805,7 @@ Public Class bIntAdvice
         Try
             Return objDepositMaster.GetDataForFDIntTallyRep1(AddCloseDeposit, showzero, ConsiderOverDueDeposit, pFromAcType, pToAcType, FrIntAmt, ToIntAmt, mBranchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDataForFDIntTallyRep", g_modName)
+            Throw LANVOVEXError(ex, "GetDataForFDIntTallyRep", g_modName)
         Finally
             objDepositMaster = Nothing
         End Try
@@ -821,7 +821,7 @@ Public Class bIntAdvice
         Try
             Return objDTrnLoanDetails.GetDataForLoanIntTallyRep1(AddCloseLoan, showzero, pFromAcType, pToAcType, mCurrencyCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDataForLoanIntTallyRep", g_modName)
+            Throw LANVOVEXError(ex, "GetDataForLoanIntTallyRep", g_modName)
         Finally
             objDTrnLoanDetails = Nothing
         End Try

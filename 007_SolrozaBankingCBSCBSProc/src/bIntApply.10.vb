@@ -95,7 +95,7 @@ Partial Public Class bIntApply
             Loop
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fTrsfDataToInterestMaster", g_modName)
+            Throw LANVOVEXError(ex, "fTrsfDataToInterestMaster", g_modName)
         Finally
             objdData = Nothing
         End Try
@@ -127,7 +127,7 @@ Partial Public Class bIntApply
             str = " update LoanDetails set  DuePrinciple = 0 where DuePrinciple < 0 and branchcode = " & pBranchCode & " and Acno = " & pAcNo
             objdIntCalc.ExecCmd(str)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateLoanDeatils", g_modName)
+            Throw LANVOVEXError(ex, "UpdateLoanDeatils", g_modName)
         End Try
     End Function
 
@@ -211,7 +211,7 @@ Partial Public Class bIntApply
             Return Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fPartyInterestInd7Appl", g_modName)
+            Throw LANVOVEXError(ex, "fPartyInterestInd7Appl", g_modName)
         End Try
 
     End Function
@@ -268,7 +268,7 @@ Partial Public Class bIntApply
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "AddRecToTDSMaster", "bAcClosing")
+            Throw LANVOVEXError(ex, "AddRecToTDSMaster", "bAcClosing")
         Finally
             objAcs = Nothing
             clTDSMstAddDel = Nothing
@@ -387,7 +387,7 @@ Partial Public Class bIntApply
             End If
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckAndGenerateTODEntryAtInterestApply", g_modName)
+            Throw LANVOVEXError(ex, "CheckAndGenerateTODEntryAtInterestApply", g_modName)
         Finally
             ' These class fields are cleared on every exit, including after errors.
             lngDailyAuto = 0
@@ -432,7 +432,7 @@ Partial Public Class bIntApply
                 .InsertUpdateRecord(DataUpdateEnum.eInsert)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateCFATransactionForInt", g_modName)
+            Throw LANVOVEXError(ex, "GenerateCFATransactionForInt", g_modName)
         End Try
     End Sub
 
@@ -456,7 +456,7 @@ Partial Public Class bIntApply
             End With
             Return mDrawingPower
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTotalDP", g_modName)
+            Throw LANVOVEXError(ex, "GetTotalDP", g_modName)
         End Try
     End Function
     Private Sub UpdateLoanIntApplyAmt(ByVal dblAcno As Double, ByVal decIntapplyAmt As Decimal, ByVal dtIntApplyDate As Date)
@@ -478,7 +478,7 @@ Partial Public Class bIntApply
                 objDInt.UpdateLoanIntApplyAmt(dblAcno, intSerialno, decIntapplyAmt)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateLoanIntApplyAmt", g_modName)
+            Throw LANVOVEXError(ex, "UpdateLoanIntApplyAmt", g_modName)
         Finally
             If rsLoan IsNot Nothing Then
                 rsLoan.Rows.Clear()

@@ -464,7 +464,7 @@ ContinueLoan:
 
         Catch ex As Exception
             ' Postings already made for earlier pairs are not reversed here.
-            Throw basGen.VSTLError(ex, "fBrAcTypeWise", g_modName)
+            Throw basGen.LANVOVEXError(ex, "fBrAcTypeWise", g_modName)
         End Try
     End Function
 End Class

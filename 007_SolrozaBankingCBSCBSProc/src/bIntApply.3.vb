@@ -26,7 +26,7 @@ Partial Public Class bIntApply
             End If
 
         Catch excp As Exception
-            Throw VSTLError(excp, cFunName, g_modName)
+            Throw LANVOVEXError(excp, cFunName, g_modName)
         Finally
         End Try
     End Function
@@ -281,7 +281,7 @@ Partial Public Class bIntApply
                 Next
             End With
         Catch excp As Exception
-            Throw VSTLError(excp, cFunName, g_modName)
+            Throw LANVOVEXError(excp, cFunName, g_modName)
         Finally
             objAmortiseIntChg = Nothing
         End Try
@@ -326,7 +326,7 @@ Partial Public Class bIntApply
                 End If
             Next
         Catch excp As Exception
-            Throw VSTLError(excp, cFunName, g_modName)
+            Throw LANVOVEXError(excp, cFunName, g_modName)
         Finally
         End Try
     End Function

@@ -14,7 +14,7 @@ Partial Public Class bIntApply
 #Region "Apply Normal Cr"
     ''' <summary>
     ''' Posts positive credit interest for accounts with InterestIndCr = 0. Returns Nothing; any
-    ''' error is rethrown through VSTLError with this routine's name.
+    ''' error is rethrown through LANVOVEXError with this routine's name.
     ''' </summary>
     Private Function fApplyNormalCr() As Object
         Try
@@ -81,7 +81,7 @@ Partial Public Class bIntApply
             Exit Function
 
         Catch ex As Exception
-            Throw (VSTLError(ex, "fApplyNormalCr", g_modName))
+            Throw (LANVOVEXError(ex, "fApplyNormalCr", g_modName))
         End Try
 
     End Function
@@ -158,7 +158,7 @@ Partial Public Class bIntApply
             Exit Function
 
         Catch ex As Exception
-            Throw (VSTLError(ex, "fApplyNormalCrIslamic", g_modName))
+            Throw (LANVOVEXError(ex, "fApplyNormalCrIslamic", g_modName))
         End Try
 
     End Function
@@ -240,7 +240,7 @@ Partial Public Class bIntApply
             Exit Function
 
         Catch ex As Exception
-            Throw (VSTLError(ex, "fApplyPenalDr", g_modName))
+            Throw (LANVOVEXError(ex, "fApplyPenalDr", g_modName))
         End Try
 
     End Function
@@ -290,7 +290,7 @@ Partial Public Class bIntApply
             Exit Function
 
         Catch ex As Exception
-            Throw (VSTLError(ex, "fApplyFLDSIQDr", g_modName))
+            Throw (LANVOVEXError(ex, "fApplyFLDSIQDr", g_modName))
         End Try
 
     End Function
@@ -340,7 +340,7 @@ Partial Public Class bIntApply
             Exit Function
 
         Catch ex As Exception
-            Throw (VSTLError(ex, "fApplyAccum", g_modName))
+            Throw (LANVOVEXError(ex, "fApplyAccum", g_modName))
         End Try
 
     End Function
@@ -403,7 +403,7 @@ Partial Public Class bIntApply
             Exit Function
 
         Catch ex As Exception
-            Throw (VSTLError(ex, "fApplyAccumEVBEFEN", g_modName))
+            Throw (LANVOVEXError(ex, "fApplyAccumEVBEFEN", g_modName))
         End Try
 
     End Function

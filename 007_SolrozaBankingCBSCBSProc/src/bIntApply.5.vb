@@ -42,7 +42,7 @@ Partial Public Class bIntApply
                 End If
             Next
         Catch ex As Exception
-            Throw VSTLError(ex, "fApplyAccumCr", g_modName)
+            Throw LANVOVEXError(ex, "fApplyAccumCr", g_modName)
         Finally
         End Try
     End Function
@@ -322,7 +322,7 @@ skippingmsgagain:           vnDTAmount = IIf(IsDBNull(drAcMst("PenalInterest")),
             Next
             Return Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "fApplyInd7", g_modName)
+            Throw LANVOVEXError(ex, "fApplyInd7", g_modName)
         Finally
         End Try
     End Function
@@ -355,7 +355,7 @@ skippingmsgagain:           vnDTAmount = IIf(IsDBNull(drAcMst("PenalInterest")),
             Next
             Return Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "fApplyInd7cr", g_modName)
+            Throw LANVOVEXError(ex, "fApplyInd7cr", g_modName)
         Finally
         End Try
     End Function

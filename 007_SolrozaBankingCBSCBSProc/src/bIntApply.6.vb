@@ -54,7 +54,7 @@ Partial Public Class bIntApply
             Next 'For FilteredView.Count
             Return Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "fApplyTaxOnDrInt", g_modName)
+            Throw LANVOVEXError(ex, "fApplyTaxOnDrInt", g_modName)
         Finally
 
         End Try
@@ -99,7 +99,7 @@ Partial Public Class bIntApply
             Next
             Return Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "fApplyTaxOnCrInt", g_modName)
+            Throw LANVOVEXError(ex, "fApplyTaxOnCrInt", g_modName)
         Finally
 
         End Try
@@ -189,7 +189,7 @@ Partial Public Class bIntApply
             End With
             Return Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "sSaveDailyTrn", g_modName)
+            Throw LANVOVEXError(ex, "sSaveDailyTrn", g_modName)
         Finally
 
         End Try
@@ -279,7 +279,7 @@ Partial Public Class bIntApply
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "sPostAggIntInd7Entry", g_modName)
+            Throw LANVOVEXError(ex, "sPostAggIntInd7Entry", g_modName)
         Finally
 
         End Try

@@ -156,7 +156,7 @@ Partial Public Class bIntApply
 ExitProc:
             Exit Sub
         Catch ex As Exception
-            Throw VSTLError(ex, "sFwdIntProvision", g_modName)
+            Throw LANVOVEXError(ex, "sFwdIntProvision", g_modName)
         Finally
         End Try
     End Sub
@@ -193,7 +193,7 @@ ExitProc:
             objdIntCalc.ExecCmd(strSelectQuery)
             Exit Sub
         Catch ex As Exception
-            Throw VSTLError(ex, "sPostDataForGracePrdInt", g_modName)
+            Throw LANVOVEXError(ex, "sPostDataForGracePrdInt", g_modName)
         Finally
         End Try
     End Sub
@@ -272,7 +272,7 @@ ExitProc:
             objDInt.InsertUpdateRecord(rs)
             Exit Sub
         Catch ex As Exception
-            Throw VSTLError(ex, "sPostDataForNormalInt", g_modName)
+            Throw LANVOVEXError(ex, "sPostDataForNormalInt", g_modName)
         Finally
             objmethods = Nothing
         End Try
@@ -324,7 +324,7 @@ ExitProc:
             objdIntCalc.ExecCmd(strSelectQuery)
             Exit Sub
         Catch ex As Exception
-            Throw VSTLError(ex, "sPostDataForSimpleInt", g_modName)
+            Throw LANVOVEXError(ex, "sPostDataForSimpleInt", g_modName)
         Finally
         End Try
     End Sub
@@ -366,7 +366,7 @@ ExitProc:
             If ConsiderRange = True Then
                 ' Both bounds go through CDec and the invariant culture, so the SQL always gets
                 ' '.' as the decimal separator whatever the locale. Non-numeric text throws here
-                ' and is rethrown through VSTLError.
+                ' and is rethrown through LANVOVEXError.
                 strSelectQuery = strSelectQuery & " and a.acno between " & _
                     CDec(txtFromAcNo).ToString(System.Globalization.CultureInfo.InvariantCulture) & _
                     " and " & CDec(txtToAcNo).ToString(System.Globalization.CultureInfo.InvariantCulture)
@@ -390,7 +390,7 @@ ExitProc:
             objDInt.InsertUpdateRecord(rs)
             Exit Sub
         Catch ex As Exception
-            Throw VSTLError(ex, "sPostDataforNPAInt", g_modName)
+            Throw LANVOVEXError(ex, "sPostDataforNPAInt", g_modName)
         Finally
         End Try
     End Sub

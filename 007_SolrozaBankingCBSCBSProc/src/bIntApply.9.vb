@@ -167,7 +167,7 @@ Partial Public Class bIntApply
 
             Return Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "fDistributeIntInMultiAc", g_modName)
+            Throw LANVOVEXError(ex, "fDistributeIntInMultiAc", g_modName)
         Finally
 
         End Try
@@ -224,7 +224,7 @@ Partial Public Class bIntApply
             End With
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetIntAplAc", g_modName)
+            Throw LANVOVEXError(ex, "fGetIntAplAc", g_modName)
         Finally
             mbAcMst = Nothing
         End Try
@@ -280,7 +280,7 @@ Partial Public Class bIntApply
             Next
             Return retStr
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetMultipleIntAplAc", g_modName)
+            Throw LANVOVEXError(ex, "fGetMultipleIntAplAc", g_modName)
         Finally
             rsTemp = Nothing
         End Try
@@ -322,7 +322,7 @@ Partial Public Class bIntApply
             Next drAcMst
             Exit Sub
         Catch ex As Exception
-            Throw VSTLError(ex, "fTrsfDataToIntAppliedDetails", g_modName)
+            Throw LANVOVEXError(ex, "fTrsfDataToIntAppliedDetails", g_modName)
         Finally
             drNew = Nothing
         End Try

@@ -229,7 +229,7 @@ Partial Public Class bIntApply
 		Try
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "ApplyIntForAcNo", g_modName)
+			Throw LANVOVEXError(ex, "ApplyIntForAcNo", g_modName)
 
 		Finally
 
@@ -386,7 +386,7 @@ NextOne:         'change due to at working date when we are trying to calculate 
 
         Catch ex As Exception
             ' Errors are rethrown tagged with the method and module name.
-            Throw VSTLError(ex, "fBrAcTypeWiseIntInd7Appl", g_modName)
+            Throw LANVOVEXError(ex, "fBrAcTypeWiseIntInd7Appl", g_modName)
 		Finally
 			
 		End Try

@@ -350,7 +350,7 @@ Public Class bIntCalc
             X = 0
             Check = 0
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
         Finally
         End Try
     End Function
@@ -371,7 +371,7 @@ Public Class bIntCalc
             End If
             CheckEndingDate = True
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckEndingDate", g_modName)
+            Throw LANVOVEXError(ex, "CheckEndingDate", g_modName)
         Finally
         End Try
     End Function
@@ -404,7 +404,7 @@ Public Class bIntCalc
             objDataLayer = New dIntCalc
             Return objDataLayer.sGetRsForIntCal(pFromBr, pToBr, pFromAcno, pToAcno, pFrAcType, pToAcType, blnForStaffOnly, blnAtTimeOfIntcal, blnIsLoanAc)
         Catch ex As Exception
-            Throw VSTLError(ex, "sgetRsForIntCal", g_modName)
+            Throw LANVOVEXError(ex, "sgetRsForIntCal", g_modName)
         Finally
             objDataLayer = Nothing
         End Try
@@ -416,7 +416,7 @@ Public Class bIntCalc
             objDataLayer = New dIntCalc
             Return objDataLayer.sGetRsForIntCalCFA(pFromBr, pToBr, pFromAcno, pToAcno, pFrAcType, pToAcType)
         Catch ex As Exception
-            Throw VSTLError(ex, "sGetRsForIntCalCFA", g_modName)
+            Throw LANVOVEXError(ex, "sGetRsForIntCalCFA", g_modName)
         Finally
             objDataLayer = Nothing
         End Try
@@ -434,7 +434,7 @@ Public Class bIntCalc
                 Return objDataLayer.sGetRsForCFAIntCal(pFromBr, pToBr, mAcType)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "sGetRsForIntCalCFA", g_modName)
+            Throw LANVOVEXError(ex, "sGetRsForIntCalCFA", g_modName)
         Finally
             objDataLayer = Nothing
         End Try
@@ -446,7 +446,7 @@ Public Class bIntCalc
             objDataLayer = New dIntCalc
             Return objDataLayer.sGetRsForIntCalSelectedAcTypes(pFromBr, pToBr, mAcType, blnForStaffOnly, blnAtTimeOfIntcal, blnIsForLoanAc)
         Catch ex As Exception
-            Throw VSTLError(ex, "sGetRsForIntCalSelectedAcTypes", g_modName)
+            Throw LANVOVEXError(ex, "sGetRsForIntCalSelectedAcTypes", g_modName)
         Finally
             objDataLayer = Nothing
         End Try
@@ -864,7 +864,7 @@ Public Class bIntCalc
             ' Always returns an empty string; failures surface through ErrorStr or an exception.
             Return vbNullString
         Catch ex As Exception
-            Throw VSTLError(ex, "FindIntForAcClosing", g_modName)
+            Throw LANVOVEXError(ex, "FindIntForAcClosing", g_modName)
         Finally
             bAc = Nothing
             bSbCAIntCalc = Nothing
@@ -910,7 +910,7 @@ Public Class bIntCalc
             End If
             IsValidForSngAc = blnIsValidAcNo
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidForSngAc", g_modName)
+            Throw LANVOVEXError(ex, "IsValidForSngAc", g_modName)
         Finally
             bAc = Nothing
         End Try
@@ -963,7 +963,7 @@ Public Class bIntCalc
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetIntAplAc", g_modName)
+            Throw LANVOVEXError(ex, "fGetIntAplAc", g_modName)
         Finally
             bAccount = Nothing
         End Try
@@ -1010,7 +1010,7 @@ Public Class bIntCalc
             Return rsIntAplDet
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetMultipleIntAplAc", g_modName)
+            Throw LANVOVEXError(ex, "fGetMultipleIntAplAc", g_modName)
         Finally
             bInterestPaymentDetail = Nothing
         End Try
@@ -1026,7 +1026,7 @@ Public Class bIntCalc
         Try
             GetIntCalcDataForDispRpt = objDIntCalDL.GetIntCalcDataForDispRpt(pFromAcno, pToAcno, pFromDate, pToDate, pReportDesc)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetIntCalcDataForDispRpt", g_modName)
+            Throw LANVOVEXError(ex, "GetIntCalcDataForDispRpt", g_modName)
         Finally
             objDIntCalDL = Nothing
         End Try
@@ -1041,7 +1041,7 @@ Public Class bIntCalc
         Try
             GetIntCalcDataForDispRptForDaily = objDIntCalDL.GetIntCalcDataForDispRptForDaily(pFromAcno, pToAcno, pFromDate, pToDate, pReportDesc, mStrDummTableName, mKeyCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetIntCalcDataForDispRptForDaily", g_modName)
+            Throw LANVOVEXError(ex, "GetIntCalcDataForDispRptForDaily", g_modName)
         Finally
             objDIntCalDL = Nothing
         End Try
@@ -1056,7 +1056,7 @@ Public Class bIntCalc
         Try
             DeleteIntCalcData = objDIntCalDL.DeleteIntCalcData(pReportDesc)
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteIntCalcData", g_modName)
+            Throw LANVOVEXError(ex, "DeleteIntCalcData", g_modName)
         Finally
             objDIntCalDL = Nothing
         End Try
@@ -1070,7 +1070,7 @@ Public Class bIntCalc
             objDataLayer = New dIntCalc
             Return objDataLayer.sGetRsForIntCal_ARS(pFromBr, pToBr, pFromAcno, pToAcno, pFrAcType, pToAcType, blnForStaffOnly, blnAtTimeOfIntcal, blnIsLoanAc, pIsForMultipleActype, mAcType, pForClosing)
         Catch ex As Exception
-            Throw VSTLError(ex, "sGetRsForIntCal_ARS", g_modName)
+            Throw LANVOVEXError(ex, "sGetRsForIntCal_ARS", g_modName)
         Finally
             objDataLayer = Nothing
         End Try
@@ -1131,7 +1131,7 @@ Public Class bIntCalc
             End With
             Return mLateInt
         Catch ex As Exception
-            Throw VSTLError(ex, "Calc_Late_Int_For_Adv", g_modName)
+            Throw LANVOVEXError(ex, "Calc_Late_Int_For_Adv", g_modName)
         Finally
         End Try
     End Function
@@ -1173,7 +1173,7 @@ Public Class bIntCalc
             End With
             Exit Sub
         Catch ex As Exception
-            Throw VSTLError(ex, "Calc_Late_Int_For_Adv", g_modName)
+            Throw LANVOVEXError(ex, "Calc_Late_Int_For_Adv", g_modName)
         Finally
             mdr = Nothing
         End Try
@@ -1275,7 +1275,7 @@ Public Class bIntCalc
             objDIntCal.ExecCmd("Update LateIntLog set Status = 1 where " & objDIntCal.GetIsNullForSQL & "(status,0) = 0 and acno = " & pAcno)
             PostLateInterestVouchers_Adv_Ac = True
         Catch ex As Exception
-            Throw VSTLError(ex, "Calc_Late_Int_For_Adv", g_modName)
+            Throw LANVOVEXError(ex, "Calc_Late_Int_For_Adv", g_modName)
         Finally
             mLoanDetails = Nothing
             objDailyTran = Nothing
@@ -1399,7 +1399,7 @@ Public Class bIntCalc
             CalculateLateInterest = mLateInt
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CalculateLateInterest", g_modName)
+            Throw LANVOVEXError(ex, "CalculateLateInterest", g_modName)
         Finally
         End Try
     End Function

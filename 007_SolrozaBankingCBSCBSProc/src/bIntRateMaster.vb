@@ -422,7 +422,7 @@ Public Class bIntRateMaster
             Rate10 = IIf(IsDBNull(rsMain.Rows(0).Item("Rate10")), 0, rsMain.Rows(0).Item("Rate10"))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -467,7 +467,7 @@ Public Class bIntRateMaster
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
 
     End Sub
@@ -493,7 +493,7 @@ Public Class bIntRateMaster
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             objInput = Nothing
         End Try
@@ -515,7 +515,7 @@ Public Class bIntRateMaster
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             objInput = Nothing
         End Try
@@ -569,7 +569,7 @@ Public Class bIntRateMaster
             InsertUpdateRecord = blnDone
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             objInput = Nothing
         End Try
@@ -602,7 +602,7 @@ Public Class bIntRateMaster
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -619,7 +619,7 @@ Public Class bIntRateMaster
                 GetRecordByConditional = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByConditional", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordByConditional", g_modName)
         End Try
     End Function
     'ChangeDetails and History------------------------------------------------------------------------
@@ -787,7 +787,7 @@ Public Class bIntRateMaster
             ' reached when an exception is thrown.
             pBatchID = 0
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", g_modName)
+            Throw LANVOVEXError(ex, "RecordChanges", g_modName)
         Finally
             objReceipt = Nothing
         End Try
@@ -842,7 +842,7 @@ Public Class bIntRateMaster
             ' or column.
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "ReverseInterestDetails", g_modName)
+            Throw LANVOVEXError(ex, "ReverseInterestDetails", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -867,7 +867,7 @@ Public Class bIntRateMaster
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAutoNo", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordByAutoNo", g_modName)
         Finally
             objInput = Nothing
         End Try
@@ -891,7 +891,7 @@ Public Class bIntRateMaster
             Return rsMain
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             objInput = Nothing
         End Try

@@ -72,7 +72,7 @@ Public Class bIntRateMasterDefault
             DefRate = IIf(IsDBNull(rsMain.Rows(0)("DefRate")), 0, rsMain.Rows(0)("DefRate"))
             NewRate = IIf(IsDBNull(rsMain.Rows(0)("NewRate")), 0, rsMain.Rows(0)("NewRate"))
         Catch ex As Exception
-            Throw VSTLError(ex, cProcName, g_modName)
+            Throw LANVOVEXError(ex, cProcName, g_modName)
         End Try
     End Sub
 
@@ -85,7 +85,7 @@ Public Class bIntRateMasterDefault
             dr("DefRate") = DefRate
             dr("NewRate") = NewRate
         Catch ex As Exception
-            Throw VSTLError(ex, cProcName, g_modName)
+            Throw LANVOVEXError(ex, cProcName, g_modName)
         End Try
     End Sub
 
@@ -105,7 +105,7 @@ Public Class bIntRateMasterDefault
                 GetRecord = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, cProcName, g_modName)
+            Throw LANVOVEXError(ex, cProcName, g_modName)
         Finally
             obj = Nothing
         End Try
@@ -146,7 +146,7 @@ Public Class bIntRateMasterDefault
                 FillProperties()
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, cProcName, g_modName)
+            Throw LANVOVEXError(ex, cProcName, g_modName)
         Finally
             obj = Nothing
         End Try

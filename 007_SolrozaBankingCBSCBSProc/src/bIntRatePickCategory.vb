@@ -119,7 +119,7 @@ Public Class bIntRatePickCategory
             EffectiveFrom = IIf(IsDBNull(rsMain.Rows(0)("EffectiveFrom")), System.DBNull.Value, rsMain.Rows(0)("EffectiveFrom"))
             EffectiveTo = IIf(IsDBNull(rsMain.Rows(0)("EffectiveTo")), System.DBNull.Value, rsMain.Rows(0)("EffectiveTo"))
         Catch ex As Exception
-            Throw VSTLError(ex, cProcName, g_modName)
+            Throw LANVOVEXError(ex, cProcName, g_modName)
         End Try
     End Sub
 
@@ -139,7 +139,7 @@ Public Class bIntRatePickCategory
             dr("EffFromDate") = EffectiveFrom
             dr("EffToDAte") = EffectiveTo
         Catch ex As Exception
-            Throw VSTLError(ex, cProcName, g_modName)
+            Throw LANVOVEXError(ex, cProcName, g_modName)
         End Try
     End Sub
 
@@ -157,7 +157,7 @@ Public Class bIntRatePickCategory
                 GetRecord = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, cProcName, g_modName)
+            Throw LANVOVEXError(ex, cProcName, g_modName)
         Finally
             obj = Nothing
         End Try
@@ -189,7 +189,7 @@ Public Class bIntRatePickCategory
 
             obj = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, cProcName, g_modName)
+            Throw LANVOVEXError(ex, cProcName, g_modName)
         Finally
             obj = Nothing
         End Try
@@ -208,7 +208,7 @@ Public Class bIntRatePickCategory
             rstData = obj.GetCategoryForCode(pCode, SearchBasisEnum.sbByCode)
             GetCategoryForCode = rstData
         Catch ex As Exception
-            Throw VSTLError(ex, cProcName, g_modName)
+            Throw LANVOVEXError(ex, cProcName, g_modName)
         Finally
             obj = Nothing
             ' Clearing the local does not affect the table already returned, which the function
@@ -227,7 +227,7 @@ Public Class bIntRatePickCategory
             rstData = obj.GetCategoryForCode(pFullKey, SearchBasisEnum.sbByFullKey)
             GetCategoryByFullKey = rstData
         Catch ex As Exception
-            Throw VSTLError(ex, cProcName, g_modName)
+            Throw LANVOVEXError(ex, cProcName, g_modName)
         Finally
             obj = Nothing
             rstData = Nothing
@@ -244,7 +244,7 @@ Public Class bIntRatePickCategory
             rstData = obj.GetCategoryForCode(pBasicKey, SearchBasisEnum.sbByBasicKey)
             GetCategoryByBasicKey = rstData
         Catch ex As Exception
-            Throw VSTLError(ex, cProcName, g_modName)
+            Throw LANVOVEXError(ex, cProcName, g_modName)
         Finally
             obj = Nothing
             rstData = Nothing
@@ -261,7 +261,7 @@ Public Class bIntRatePickCategory
             obj = New dIntRatePickCategory
             GetCategoryListForCode = obj.GetCategoryForCode(pCode, SearchBasisEnum.sbByCode)
         Catch ex As Exception
-            Throw VSTLError(ex, cProcName, g_modName)
+            Throw LANVOVEXError(ex, cProcName, g_modName)
         Finally
             obj = Nothing
         End Try
@@ -283,7 +283,7 @@ Public Class bIntRatePickCategory
 
             InsertByRs = obj.InsertUpdateRecord(pRS)
         Catch ex As Exception
-            Throw VSTLError(ex, cProcName, g_modName)
+            Throw LANVOVEXError(ex, cProcName, g_modName)
         Finally
             obj = Nothing
             rstData = Nothing

@@ -81,7 +81,7 @@ Public Class bIntRatePickLmtSlab
             FKSlab = IIf(IsDBNull(rsMain.Rows(0)("FKSlab")), "", rsMain.Rows(0)("FKSlab"))
             PKLmtSlab = IIf(IsDBNull(rsMain.Rows(0)("PKLmtSlab")), "", rsMain.Rows(0)("PKLmtSlab"))
         Catch ex As Exception
-            Throw VSTLError(ex, cProcName, g_modName)
+            Throw LANVOVEXError(ex, cProcName, g_modName)
         End Try
     End Sub
 
@@ -98,7 +98,7 @@ Public Class bIntRatePickLmtSlab
             dr("FKSlab") = IIf(FKSlab = "", System.DBNull.Value, FKSlab)
             dr("PKLmtSlab") = IIf(PKLmtSlab = "", System.DBNull.Value, PKLmtSlab)
         Catch ex As Exception
-            Throw VSTLError(ex, cProcName, g_modName)
+            Throw LANVOVEXError(ex, cProcName, g_modName)
         End Try
     End Sub
 
@@ -117,7 +117,7 @@ Public Class bIntRatePickLmtSlab
                 GetRecord = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, cProcName, g_modName)
+            Throw LANVOVEXError(ex, cProcName, g_modName)
         Finally
             obj = Nothing
         End Try
@@ -143,7 +143,7 @@ Public Class bIntRatePickLmtSlab
 
             obj = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, cProcName, g_modName)
+            Throw LANVOVEXError(ex, cProcName, g_modName)
         Finally
             obj = Nothing
         End Try
@@ -160,7 +160,7 @@ Public Class bIntRatePickLmtSlab
             rstData = obj.GetLimitForCode(pSlabCode, SearchBasisEnum.sbByCode)
             GetLimitForSlab = rstData
         Catch ex As Exception
-            Throw VSTLError(ex, cProcName, g_modName)
+            Throw LANVOVEXError(ex, cProcName, g_modName)
         Finally
             obj = Nothing
             ' Clearing the local leaves the returned table intact.
@@ -176,7 +176,7 @@ Public Class bIntRatePickLmtSlab
             rstData = obj.GetLimitForCode(pFullKey, SearchBasisEnum.sbByFullKey)
             GetLimitByFullKey = rstData
         Catch ex As Exception
-            Throw VSTLError(ex, cProcName, g_modName)
+            Throw LANVOVEXError(ex, cProcName, g_modName)
         Finally
             obj = Nothing
             rstData = Nothing
@@ -192,7 +192,7 @@ Public Class bIntRatePickLmtSlab
             rstData = obj.GetLimitForCode(pBasicKey, SearchBasisEnum.sbByBasicKey)
             GetLimitByBasicKey = rstData
         Catch ex As Exception
-            Throw VSTLError(ex, cProcName, g_modName)
+            Throw LANVOVEXError(ex, cProcName, g_modName)
         Finally
             obj = Nothing
             rstData = Nothing
@@ -215,7 +215,7 @@ Public Class bIntRatePickLmtSlab
 
             InsertByRs = obj.InsertUpdateRecord(pRS)
         Catch ex As Exception
-            Throw VSTLError(ex, cProcName, g_modName)
+            Throw LANVOVEXError(ex, cProcName, g_modName)
         Finally
             obj = Nothing
             rstData = Nothing

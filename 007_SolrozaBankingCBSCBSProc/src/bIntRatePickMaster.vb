@@ -45,7 +45,7 @@ Public Class bIntRatePickMaster : Inherits BusinessCommon
             Code = IIf(IsDBNull(rsMain.Rows(0)("Code")), "", rsMain.Rows(0)("Code"))
             Description = IIf(IsDBNull(rsMain.Rows(0)("Description")), "", rsMain.Rows(0)("Description"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
     Private Sub FillRs()
@@ -55,7 +55,7 @@ Public Class bIntRatePickMaster : Inherits BusinessCommon
             dr("Code") = IIf(Code = "", DBNull.Value, Code)
             dr("Description") = IIf(Description = "", DBNull.Value, Description)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
     Public Function GetRecord(ByRef PrimKey As String) As Boolean
@@ -76,7 +76,7 @@ Public Class bIntRatePickMaster : Inherits BusinessCommon
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -101,7 +101,7 @@ Public Class bIntRatePickMaster : Inherits BusinessCommon
             End If
             Return blnSucceed
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             objData = Nothing
         End Try

@@ -113,7 +113,7 @@ Public Class bIntRatePickSlab : Inherits BusinessCommon
             PKSlab = IIf(IsDBNull(rsMain.Rows(0)("PKSlab")) = True, "", rsMain.Rows(0)("PKSlab"))
             FKCategory = IIf(IsDBNull(rsMain.Rows(0)("FKCategory")) = True, "", rsMain.Rows(0)("FKCategory"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
     Private Sub FillRs()
@@ -128,7 +128,7 @@ Public Class bIntRatePickSlab : Inherits BusinessCommon
             dr("PKSlab") = IIf(PKSlab = "", DBNull.Value, PKSlab)
             dr("FKCategory") = IIf(FKCategory = "", DBNull.Value, FKCategory)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
     ''' <summary>
@@ -147,7 +147,7 @@ Public Class bIntRatePickSlab : Inherits BusinessCommon
                 objData = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -173,7 +173,7 @@ Public Class bIntRatePickSlab : Inherits BusinessCommon
             End If
             Return blnSucceed
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -190,7 +190,7 @@ Public Class bIntRatePickSlab : Inherits BusinessCommon
             rsReturn = objData.GetSlabForCode(pCatCode, EnumClass.SearchBasisEnum.FETCH_BY_COMMONCODE)
             Return rsReturn
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSlabForCategory", g_modName)
+            Throw LANVOVEXError(ex, "GetSlabForCategory", g_modName)
         Finally
             objData = Nothing
             ' Clearing rsReturn in Finally does not affect the caller, because Return has
@@ -205,7 +205,7 @@ Public Class bIntRatePickSlab : Inherits BusinessCommon
             rsReturn = objData.GetSlabForCode(pFullKey, EnumClass.SearchBasisEnum.FETCH_BY_FULLKEY)
             Return rsReturn
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSlabByFullKey", g_modName)
+            Throw LANVOVEXError(ex, "GetSlabByFullKey", g_modName)
         Finally
             objData = Nothing
             rsReturn = Nothing
@@ -218,7 +218,7 @@ Public Class bIntRatePickSlab : Inherits BusinessCommon
             rsReturn = objData.GetSlabForCode(pBasicKey, EnumClass.SearchBasisEnum.FETCH_BY_BASICKEY)
             Return rsReturn
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSlabByBasicKey", g_modName)
+            Throw LANVOVEXError(ex, "GetSlabByBasicKey", g_modName)
         Finally
             objData = Nothing
             rsReturn = Nothing
@@ -235,7 +235,7 @@ Public Class bIntRatePickSlab : Inherits BusinessCommon
             rsReturn = objData.GetSlabForAcMaster(pKeyCode, pCurLoanAmt, pForDate)
             Return rsReturn
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSlabForAcMaster", g_modName)
+            Throw LANVOVEXError(ex, "GetSlabForAcMaster", g_modName)
         Finally
             objData = Nothing
             rsReturn = Nothing
@@ -254,7 +254,7 @@ Public Class bIntRatePickSlab : Inherits BusinessCommon
             CopyUIRsToDBRs(pRS, rsView)
             InsertByRs = objData.InsertUpdateRecord(pRS)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertByRs", g_modName)
+            Throw LANVOVEXError(ex, "InsertByRs", g_modName)
         Finally
             objData = Nothing
             ' Clearing the locals in Finally has no effect on the Boolean already assigned to

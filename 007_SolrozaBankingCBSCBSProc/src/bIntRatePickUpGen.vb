@@ -96,21 +96,21 @@ Public Class bIntRatePickUpGen : Inherits BusinessCommon
         Try
             GetCategoryForCode = pobjIntRtPkCat.GetCategoryForCode(pCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCategoryForCode", g_modName)
+            Throw LANVOVEXError(ex, "GetCategoryForCode", g_modName)
         End Try
     End Function
     Public Function GetSlabForCategory(ByVal pCatCode As String) As DataTable
         Try
             Return pobjIntRtPkSlab.GetSlabForCategory(pCatCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSlabForCategory", g_modName)
+            Throw LANVOVEXError(ex, "GetSlabForCategory", g_modName)
         End Try
     End Function
     Public Function GetLimitForSlab(ByVal pSlabCode As String) As DataTable
         Try
             Return pobjIntRtPkLmt.GetLimitForSlab(pSlabCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLimitForSlab", g_modName)
+            Throw LANVOVEXError(ex, "GetLimitForSlab", g_modName)
         End Try
     End Function
 
@@ -118,21 +118,21 @@ Public Class bIntRatePickUpGen : Inherits BusinessCommon
         Try
             Return pobjIntRtPkCat.GetCategoryByFullKey(pFullKey)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCategoryByFullKey", g_modName)
+            Throw LANVOVEXError(ex, "GetCategoryByFullKey", g_modName)
         End Try
     End Function
     Public Function GetSlabByFullKey(ByVal pFullKey As String) As DataTable
         Try
             Return pobjIntRtPkSlab.GetSlabByFullKey(pFullKey)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSlabByFullKey", g_modName)
+            Throw LANVOVEXError(ex, "GetSlabByFullKey", g_modName)
         End Try
     End Function
     Public Function GetLimitByFullKey(ByVal pFullKey As String) As DataTable
         Try
             Return pobjIntRtPkLmt.GetLimitByFullKey(pFullKey)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLimitByFullKey", g_modName)
+            Throw LANVOVEXError(ex, "GetLimitByFullKey", g_modName)
         End Try
     End Function
 
@@ -140,21 +140,21 @@ Public Class bIntRatePickUpGen : Inherits BusinessCommon
         Try
             Return pobjIntRtPkCat.GetCategoryByBasicKey(pBasicKey)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCategoryByBasicKey", g_modName)
+            Throw LANVOVEXError(ex, "GetCategoryByBasicKey", g_modName)
         End Try
     End Function
     Public Function GetSlabByBasicKey(ByVal pBasicKey As String) As DataTable
         Try
             Return pobjIntRtPkSlab.GetSlabByBasicKey(pBasicKey)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSlabByBasicKey", g_modName)
+            Throw LANVOVEXError(ex, "GetSlabByBasicKey", g_modName)
         End Try
     End Function
     Public Function GetLimitByBasicKey(ByVal pBasicKey As String) As DataTable
         Try
             Return pobjIntRtPkLmt.GetLimitByBasicKey(pBasicKey)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLimitByBasicKey", g_modName)
+            Throw LANVOVEXError(ex, "GetLimitByBasicKey", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -166,7 +166,7 @@ Public Class bIntRatePickUpGen : Inherits BusinessCommon
             mvarRsMst = pRS
             Return Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "SetRsForMaster", g_modName)
+            Throw LANVOVEXError(ex, "SetRsForMaster", g_modName)
         End Try
     End Function
     Public Function SetRsForCategory(ByRef pRS As DataTable) As Object
@@ -174,7 +174,7 @@ Public Class bIntRatePickUpGen : Inherits BusinessCommon
             mvarRsCat = pRS
             Return Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "SetRsForCategory", g_modName)
+            Throw LANVOVEXError(ex, "SetRsForCategory", g_modName)
         End Try
     End Function
     Public Function SetRsForSlab(ByRef pRS As DataTable) As Object
@@ -182,7 +182,7 @@ Public Class bIntRatePickUpGen : Inherits BusinessCommon
             mvarRsSlab = pRS
             Return Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "SetRsForSlab", g_modName)
+            Throw LANVOVEXError(ex, "SetRsForSlab", g_modName)
         End Try
     End Function
     Public Function SetRsForLmtSlab(ByRef pRS As DataTable) As Object
@@ -190,7 +190,7 @@ Public Class bIntRatePickUpGen : Inherits BusinessCommon
             mvarRsLmt = pRS
             Return Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "SetRsForLmtSlab", g_modName)
+            Throw LANVOVEXError(ex, "SetRsForLmtSlab", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -214,14 +214,14 @@ Public Class bIntRatePickUpGen : Inherits BusinessCommon
             End If
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidMasterCode", g_modName)
+            Throw LANVOVEXError(ex, "IsValidMasterCode", g_modName)
         Finally
             objIROMst = Nothing
         End Try
     End Function
     ''' <summary>
     ''' SetRsForCategory, SetRsForSlab and SetRsForLmtSlab must be called first. If one of the
-    ''' tables is Nothing, Rows.Count throws and the error is rethrown through VSTLError.
+    ''' tables is Nothing, Rows.Count throws and the error is rethrown through LANVOVEXError.
     ''' Returns False without saving anything when any table is empty.
     ''' </summary>
     Public Function UpdateDBInBatch(ByVal isNewCode As Boolean) As Boolean
@@ -279,7 +279,7 @@ Public Class bIntRatePickUpGen : Inherits BusinessCommon
             End If
             Return tmpRes
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateDBInBatch", g_modName)
+            Throw LANVOVEXError(ex, "UpdateDBInBatch", g_modName)
         Finally
         End Try
     End Function
@@ -296,7 +296,7 @@ Public Class bIntRatePickUpGen : Inherits BusinessCommon
             End If
             Return rsTmp
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSlabByNonCodeAndAmount", g_modName)
+            Throw LANVOVEXError(ex, "GetSlabByNonCodeAndAmount", g_modName)
         Finally
             ' Clearing rsTmp in Finally does not change the table already returned.
             rsTmp = Nothing

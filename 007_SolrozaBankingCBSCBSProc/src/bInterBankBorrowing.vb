@@ -86,7 +86,7 @@ Public Class bInterBankBorrowing
 
             FillProperties(rsMain.Rows(0))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     Private Sub FillProperties(ByVal dr As DataRow)
@@ -124,7 +124,7 @@ Public Class bInterBankBorrowing
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -137,7 +137,7 @@ Public Class bInterBankBorrowing
 
             FillRs(rsMain.Rows(0))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     Private Sub FillRs(ByVal dr As DataRow)
@@ -152,7 +152,7 @@ Public Class bInterBankBorrowing
             dr("Node") = mvarNode
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -173,7 +173,7 @@ Public Class bInterBankBorrowing
             bRetValue = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
         Return bRetValue
     End Function
@@ -210,7 +210,7 @@ Public Class bInterBankBorrowing
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 
         End Try
     End Function
@@ -283,7 +283,7 @@ Public Class bInterBankBorrowing
                 oCH.AddChanges(9999, iBatchID, "InterBankBorrowing", "Opr", oldOpr, "Old Opr: " & oldOpr, Opr, "New Opr: " & Opr, BorrowingGLAcNo, 0, cWorkingDate, Opr, Opr, 1, Node, DBNull.Value, BorrowingGLAcNo, 0, 0, Node)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
     End Sub
 

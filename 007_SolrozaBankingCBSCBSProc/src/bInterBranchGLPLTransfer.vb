@@ -410,7 +410,7 @@ Public Class bInterBranchGLPLTransfer
                 TDBatchNumber = IIf(IsDBNull(.Rows(0)("TDBatchNumber")), 0, .Rows(0)("TDBatchNumber"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -456,7 +456,7 @@ Public Class bInterBranchGLPLTransfer
                 .Rows(0)("TDBatchNumber") = TDBatchNumber
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -476,7 +476,7 @@ Public Class bInterBranchGLPLTransfer
 
             dbData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -506,7 +506,7 @@ Public Class bInterBranchGLPLTransfer
             Return Result
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -624,7 +624,7 @@ Public Class bInterBranchGLPLTransfer
                 End If
             Next
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateInterBranchEntries", gModuleName)
+            Throw LANVOVEXError(ex, "GenerateInterBranchEntries", gModuleName)
         End Try
     End Sub
 

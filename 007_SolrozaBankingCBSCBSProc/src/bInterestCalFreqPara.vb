@@ -72,9 +72,9 @@ Public Class bInterestCalFreqPara
                 GetRecord = False
             End If
         Catch ex As Exception
-            ' Every failure is rethrown through VSTLError, tagged with the method and module name.
+            ' Every failure is rethrown through LANVOVEXError, tagged with the method and module name.
             ' Nothing is swallowed.
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             rdi = Nothing
         End Try
@@ -92,7 +92,7 @@ Public Class bInterestCalFreqPara
             End With
             obj = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -106,7 +106,7 @@ Public Class bInterestCalFreqPara
             dr("CrFreq") = IIf(CreditFrequency = "", 0, CreditFrequency)
             dr("DrFreq") = IIf(DebitFrequency = "", 0, DebitFrequency)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -134,7 +134,7 @@ Public Class bInterestCalFreqPara
                 FillProperties()
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             rdi = Nothing
         End Try
@@ -146,7 +146,7 @@ Public Class bInterestCalFreqPara
             rdi = New Solroza.Banking.CBS.CBSData.dInterestCalFreqPara
             GetBaseType = rdi.GetBaseType(AccountType, CurrencyCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBaseType", gModuleName)
+            Throw LANVOVEXError(ex, "GetBaseType", gModuleName)
         Finally
             rdi = Nothing
         End Try
@@ -158,7 +158,7 @@ Public Class bInterestCalFreqPara
             rdi = New Solroza.Banking.CBS.CBSData.dInterestCalFreqPara
             DeleteRecord = rdi.DeleteRecord(AccountType, CurrencyCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBaseType", gModuleName)
+            Throw LANVOVEXError(ex, "GetBaseType", gModuleName)
         Finally
             rdi = Nothing
         End Try

@@ -216,7 +216,7 @@ Public Class bInterestMaster
             NpaDate = IIf(IsDBNull(rsMain.Rows(0).Item("NpaDate")), System.DBNull.Value, rsMain.Rows(0).Item("NpaDate"))
             Npastatus = IIf(IsDBNull(rsMain.Rows(0).Item("Npastatus")), 0, rsMain.Rows(0).Item("Npastatus"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -245,7 +245,7 @@ Public Class bInterestMaster
             dr("Npastatus") = Npastatus
         Catch ex As Exception
 
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
 
 
         End Try
@@ -273,7 +273,7 @@ Public Class bInterestMaster
             rsTemp = Nothing
             rsInt = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextAuto", g_modName)
+            Throw LANVOVEXError(ex, "GetNextAuto", g_modName)
         Finally
             rsInt = Nothing
             rsTemp = Nothing
@@ -297,7 +297,7 @@ Public Class bInterestMaster
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             rsInt = Nothing
         End Try
@@ -333,7 +333,7 @@ Public Class bInterestMaster
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "getRecordTop", g_modName)
+            Throw LANVOVEXError(ex, "getRecordTop", g_modName)
         Finally
             rsInt = Nothing
         End Try
@@ -350,7 +350,7 @@ Public Class bInterestMaster
             rsInt = New Solroza.Banking.CBS.CBSData.dInterestMaster
             getInterestPendingSince = rsInt.getInterestPendingSince(Acno)
         Catch ex As Exception
-            Throw VSTLError(ex, "getInterestPendingSince", g_modName)
+            Throw LANVOVEXError(ex, "getInterestPendingSince", g_modName)
         Finally
             rsInt = Nothing
         End Try
@@ -366,7 +366,7 @@ Public Class bInterestMaster
             rsInt = New Solroza.Banking.CBS.CBSData.dInterestMaster
             getIntPending = rsInt.getIntPending(Acno, iType)
         Catch ex As Exception
-            Throw VSTLError(ex, "getIntPending", g_modName)
+            Throw LANVOVEXError(ex, "getIntPending", g_modName)
         Finally
             rsInt = Nothing
         End Try
@@ -387,7 +387,7 @@ Public Class bInterestMaster
             Call FillRs()
             InsertUpdateRecord = rsInt.InsertUpdateRecord(rsMain)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             rsInt = Nothing
         End Try
@@ -403,7 +403,7 @@ Public Class bInterestMaster
             rsInt = New Solroza.Banking.CBS.CBSData.dInterestMaster
             IntReceiveOnMaster = rsInt.GetIntReceiveOnMaster(Acno)
         Catch ex As Exception
-            Throw VSTLError(ex, "IntReceiveOnMaster", g_modName)
+            Throw LANVOVEXError(ex, "IntReceiveOnMaster", g_modName)
         Finally
             rsInt = Nothing
         End Try
@@ -419,7 +419,7 @@ Public Class bInterestMaster
             rsInt = New Solroza.Banking.CBS.CBSData.dInterestMaster
             MarkInterestRecordAsNormal = rsInt.MarkInterestRecordAsNormal(Acno)
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkInterestRecordAsNormal", g_modName)
+            Throw LANVOVEXError(ex, "MarkInterestRecordAsNormal", g_modName)
         Finally
             rsInt = Nothing
         End Try

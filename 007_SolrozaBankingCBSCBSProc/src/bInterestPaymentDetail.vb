@@ -242,7 +242,7 @@ Partial Public Class bInterestPaymentDetail
         Try
             ' IIf evaluates both arguments, and with Option Strict Off the chosen value is
             ' converted to the property type at run time. A value out of range for Short raises an
-            ' error, which is rethrown through VSTLError.
+            ' error, which is rethrown through LANVOVEXError.
             Auto_Renamed = IIf(IsDBNull(rsMain.Rows(0)!Auto), 0, rsMain.Rows(0)!Auto)
             BranchCode = IIf(IsDBNull(rsMain.Rows(0)!BranchCode), 0, rsMain.Rows(0)!BranchCode)
             Acno = IIf(IsDBNull(rsMain.Rows(0)!Acno), 0, rsMain.Rows(0)!Acno)
@@ -262,7 +262,7 @@ Partial Public Class bInterestPaymentDetail
             Status = IIf(IsDBNull(rsMain.Rows(0)!Status), 0, rsMain.Rows(0)!Status)
             IntMat = IIf(IsDBNull(rsMain.Rows(0)!IntMat), 0, rsMain.Rows(0)!IntMat)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
     Private Sub FillRs()
@@ -294,7 +294,7 @@ Partial Public Class bInterestPaymentDetail
             dr("IntMat") = IntMat
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
     Public Function GetRecord(ByVal AccountID As Double, ByVal SerialNumber As Short, Optional ByVal pCheckIntMaturity As Boolean = False, Optional ByVal pIsForMat As Boolean = False) As Boolean
@@ -322,7 +322,7 @@ Partial Public Class bInterestPaymentDetail
                 GetRecord = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             dPayment = Nothing
         End Try
@@ -353,7 +353,7 @@ Partial Public Class bInterestPaymentDetail
             InsertUpdateRecord = lpayment.InsertUpdateRecord(rsMain)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             lpayment = Nothing
         End Try
@@ -373,7 +373,7 @@ Partial Public Class bInterestPaymentDetail
                 GetRecordByAuto = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAuto", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordByAuto", g_modName)
         Finally
             rs = Nothing
             lpayment = Nothing
@@ -386,7 +386,7 @@ Partial Public Class bInterestPaymentDetail
             rs = New dInterestPaymentDetail
             GetList = rs.GetList(dblAcNo, intCrDr)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -401,7 +401,7 @@ Partial Public Class bInterestPaymentDetail
             ' replaced.
             GetRecordByPrimaryKeys = False
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByPrimaryKeys", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordByPrimaryKeys", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -453,7 +453,7 @@ Partial Public Class bInterestPaymentDetail
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", g_modName)
+            Throw LANVOVEXError(ex, "RecordChanges", g_modName)
         Finally
             CBhist = Nothing
             lRun = Nothing
@@ -489,7 +489,7 @@ Partial Public Class bInterestPaymentDetail
             Next
             ReverseIntPayDetails = True
         Catch ex As Exception
-            Throw VSTLError(ex, "ReverseIntPayDetails", g_modName)
+            Throw LANVOVEXError(ex, "ReverseIntPayDetails", g_modName)
         Finally
             lpayment = Nothing
         End Try
@@ -502,7 +502,7 @@ Partial Public Class bInterestPaymentDetail
             rs = New dInterestPaymentDetail
             CopyDistributionDetails = rs.CopyDistributionDetails(pFromAcNo, pFromDepositNo, pToAcNo, pToDepositNo, pblnForInterest, pblnForMaturity)
         Catch ex As Exception
-            Throw VSTLError(ex, "CopyDistributionDetails", g_modName)
+            Throw LANVOVEXError(ex, "CopyDistributionDetails", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -541,7 +541,7 @@ Partial Public Class bInterestPaymentDetail
             ' added between them.
             FetchIntMatPayAcNoPct = TDIntDistributionStr + TDMatDistributionStr
         Catch ex As Exception
-            Throw VSTLError(ex, "FetchIntMatPayAcNoPct", g_modName)
+            Throw LANVOVEXError(ex, "FetchIntMatPayAcNoPct", g_modName)
         Finally
             rsGet = Nothing
             rs = Nothing
@@ -691,7 +691,7 @@ Partial Public Class bInterestPaymentDetail
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateIntMatAcNosInBatch", g_modName)
+            Throw LANVOVEXError(ex, "UpdateIntMatAcNosInBatch", g_modName)
         Finally
             rsInt = Nothing
             lRs = Nothing
@@ -726,7 +726,7 @@ Partial Public Class bInterestPaymentDetail
             FetchIntMatPayAcNoPctForLienAc = TDIntDistributionStr + TDMatDistributionStr
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FetchIntMatPayAcNoPctForLienAc", g_modName)
+            Throw LANVOVEXError(ex, "FetchIntMatPayAcNoPctForLienAc", g_modName)
         Finally
             rsGet = Nothing
             rs = Nothing

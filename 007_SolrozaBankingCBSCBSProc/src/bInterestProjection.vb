@@ -96,7 +96,7 @@ Public Class bTDSProjection : Inherits BusinessCommon
 
     ''' <summary>
     ''' Needs rsMain to hold at least one row, because only Rows(0) is written. With no row the
-    ''' index fails and the error is wrapped by VSTLError.
+    ''' index fails and the error is wrapped by LANVOVEXError.
     ''' </summary>
     Private Sub FillRS()
         Try
@@ -122,7 +122,7 @@ Public Class bTDSProjection : Inherits BusinessCommon
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRS", g_modName)
+            Throw LANVOVEXError(ex, "FillRS", g_modName)
         End Try
     End Sub
 
@@ -144,13 +144,13 @@ Public Class bTDSProjection : Inherits BusinessCommon
                 TDSAmount = IIf(IsDBNull(.Rows(0).Item("TDSAmount")) = True, 0, .Rows(0).Item("TDSAmount"))
                 ' With Option Strict Off, the Object from the row is converted to Short at run
                 ' time. A value outside the Short range raises an overflow, which is wrapped
-                ' by VSTLError.
+                ' by LANVOVEXError.
                 WithoutTDS = IIf(IsDBNull(.Rows(0).Item("WithoutTDS")) = True, 0, .Rows(0).Item("WithoutTDS"))
 
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -168,7 +168,7 @@ Public Class bTDSProjection : Inherits BusinessCommon
                 GetRecord = True
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -198,7 +198,7 @@ Public Class bTDSProjection : Inherits BusinessCommon
             FillRS()
             Success = dataClass.InsertUpdateRecord(rsMain)
             If Not Success Then
-                ' Raised inside the Try, so the Catch below wraps it through VSTLError like
+                ' Raised inside the Try, so the Catch below wraps it through LANVOVEXError like
                 ' any other failure.
                 Err.Raise(-2147220503, g_modName, "Data Update Failed")
             End If
@@ -208,7 +208,7 @@ Public Class bTDSProjection : Inherits BusinessCommon
             dataClass = Nothing
             InsertUpdateRecord = Success
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -220,7 +220,7 @@ Public Class bTDSProjection : Inherits BusinessCommon
         Try
             DeleteAllRecord = dataClass.DeleteAllRecord(mFromAcNo, mToAcNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteAllRecord", g_modName)
+            Throw LANVOVEXError(ex, "DeleteAllRecord", g_modName)
         Finally
             dataClass = Nothing
         End Try
@@ -231,7 +231,7 @@ Public Class bTDSProjection : Inherits BusinessCommon
         Try
             GetReport = dataClass.GetReport(mFromAcno, mToAcno, mFromDepNo, mToDepNo, mDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetReport", g_modName)
+            Throw LANVOVEXError(ex, "GetReport", g_modName)
         Finally
             dataClass = Nothing
         End Try
@@ -353,7 +353,7 @@ Public Class bInterestProjection : Inherits BusinessCommon
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRS", g_modName)
+            Throw LANVOVEXError(ex, "FillRS", g_modName)
         End Try
     End Sub
 
@@ -377,7 +377,7 @@ Public Class bInterestProjection : Inherits BusinessCommon
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -394,7 +394,7 @@ Public Class bInterestProjection : Inherits BusinessCommon
                 GetRecord = True
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -426,7 +426,7 @@ Public Class bInterestProjection : Inherits BusinessCommon
             dataClass = Nothing
             InsertUpdateRecord = Success
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -438,7 +438,7 @@ Public Class bInterestProjection : Inherits BusinessCommon
         Try
             DeleteAllRecord = dataClass.DeleteAllRecord()
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteAllRecord", g_modName)
+            Throw LANVOVEXError(ex, "DeleteAllRecord", g_modName)
         Finally
             dataClass = Nothing
         End Try
@@ -448,7 +448,7 @@ Public Class bInterestProjection : Inherits BusinessCommon
         Try
             GetReport = dataClass.GetReport(mFromAcno, mToAcno, mFromDepNo, mToDepNo, mDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetReport", g_modName)
+            Throw LANVOVEXError(ex, "GetReport", g_modName)
         Finally
             dataClass = Nothing
         End Try

@@ -126,7 +126,7 @@ Partial Public Class bIntroducer
             Flag = CType(IIf(IsDBNull(rsMain.Rows(0).Item("Flag")), 0, rsMain.Rows(0).Item("Flag")), Integer)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         Finally
         End Try
     End Sub
@@ -153,7 +153,7 @@ Partial Public Class bIntroducer
             dr.Item("Flag") = IIf(Flag = 0, DBNull.Value, Flag)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         Finally
         End Try
     End Sub
@@ -178,7 +178,7 @@ Partial Public Class bIntroducer
             Else
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             dbIntroducer = Nothing
         End Try
@@ -221,7 +221,7 @@ Partial Public Class bIntroducer
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             dbIntroducer = Nothing
         End Try
@@ -248,7 +248,7 @@ Partial Public Class bIntroducer
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
 
         Finally
             dbIntroducer = Nothing
@@ -264,7 +264,7 @@ Partial Public Class bIntroducer
             Return dt.RemoveContents(AcnoID)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveContents", g_modName)
+            Throw LANVOVEXError(ex, "RemoveContents", g_modName)
 
         Finally
             dt = Nothing

@@ -47,7 +47,7 @@ Public Class bIntroducerColl
             Item = CType(mcolIntroducer.Item(Index), iIntroducer)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Item", g_modName)
+            Throw LANVOVEXError(ex, "Item", g_modName)
 
         End Try
     End Function
@@ -63,7 +63,7 @@ Public Class bIntroducerColl
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Delete", g_modName)
+            Throw LANVOVEXError(ex, "Delete", g_modName)
 
         End Try
     End Function
@@ -98,7 +98,7 @@ Public Class bIntroducerColl
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Add", g_modName)
+            Throw LANVOVEXError(ex, "Add", g_modName)
         End Try
     End Function
 
@@ -128,7 +128,7 @@ Public Class bIntroducerColl
             objIntroducer = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Sub
 
@@ -159,7 +159,7 @@ Public Class bIntroducerColl
 
 ExitSub:
         Catch ex As Exception
-            Throw VSTLError(ex, "FillCollection", g_modName)
+            Throw LANVOVEXError(ex, "FillCollection", g_modName)
         End Try
     End Sub
 
@@ -175,7 +175,7 @@ ExitSub:
                 Delete(CType(ctr, Short))
             Next ctr
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveContents", g_modName)
+            Throw LANVOVEXError(ex, "RemoveContents", g_modName)
         End Try
     End Sub
 

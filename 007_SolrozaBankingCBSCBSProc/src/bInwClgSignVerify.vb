@@ -109,7 +109,7 @@ Public Class bInwClgSignVerify
                 VerifyStatus = IIf(IsDBNull(dr("VerifyStatus")), 0, dr("VerifyStatus"))
 
             Catch ex As Exception
-                Throw VSTLError(ex, "FillProperties", gModuleName)
+                Throw LANVOVEXError(ex, "FillProperties", gModuleName)
             End Try
         End If
     End Sub
@@ -132,13 +132,13 @@ Public Class bInwClgSignVerify
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
     ''' <summary>
     ''' Returns False with strError set when nothing is found. Other failures are rethrown through
-    ''' VSTLError.
+    ''' LANVOVEXError.
     ''' </summary>
     Public Function GetRecord(ByVal pAuto As Long, ByVal pTrnDate As Object, ByVal pBrCode As Integer) As Boolean
         Try
@@ -154,7 +154,7 @@ Public Class bInwClgSignVerify
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -183,7 +183,7 @@ Public Class bInwClgSignVerify
                 FillProperties()
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -192,7 +192,7 @@ Public Class bInwClgSignVerify
         Try
             GetList = objData.GetList
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 End Class

@@ -4,7 +4,7 @@ Imports Solroza.Banking.CBS.Enums.EnumClass
 Partial Public Class bInwardClearingFile
 	Inherits BusinessCommon
 	''' <summary>
-	''' Module name passed to VSTLError, so wrapped errors name this class along with the failing
+	''' Module name passed to LANVOVEXError, so wrapped errors name this class along with the failing
 	''' method.
 	''' </summary>
 	Private Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bInwardClearingFile"
@@ -246,7 +246,7 @@ Partial Public Class bInwardClearingFile
 		Try
 			
 			' Only the first row is mapped. An empty table makes Rows(0) throw, and the error is
-			' rethrown through VSTLError.
+			' rethrown through LANVOVEXError.
 			TmpRow = rsMain.Rows(0)
 			
 			' Appending "" turns DBNull into an empty string, so Val returns 0 instead of failing.
@@ -279,7 +279,7 @@ Partial Public Class bInwardClearingFile
 
 			
 		Catch excp As Exception
-			Throw VSTLError(excp, "FillProperties", g_modName)
+			Throw LANVOVEXError(excp, "FillProperties", g_modName)
 		End Try
 		
 	End Sub
@@ -321,7 +321,7 @@ Partial Public Class bInwardClearingFile
 			
 			
 		Catch excp As Exception
-			Throw VSTLError(excp, "FillRs", g_modName)
+			Throw LANVOVEXError(excp, "FillRs", g_modName)
 		End Try
 		
 	End Sub
@@ -355,7 +355,7 @@ Partial Public Class bInwardClearingFile
 			End If
 			
 		Catch excp As Exception
-			Throw VSTLError(excp, "GetRecord", g_modName)
+			Throw LANVOVEXError(excp, "GetRecord", g_modName)
 		Finally
 			objData = Nothing
 		End Try
@@ -375,7 +375,7 @@ Partial Public Class bInwardClearingFile
 			GetStructure = objData.GetRecord(0, Nothing)
 			
 		Catch excp As Exception
-			Throw VSTLError(excp, "GetRecord", g_modName)
+			Throw LANVOVEXError(excp, "GetRecord", g_modName)
 		Finally
 			objData = Nothing
 		End Try
@@ -403,7 +403,7 @@ Partial Public Class bInwardClearingFile
 			InsertUpdateRecord = objData.InsertUpdateRecord(rsMain)
 			
 		Catch excp As Exception
-			Throw VSTLError(excp, "InsertUpdateRecord", g_modName)
+			Throw LANVOVEXError(excp, "InsertUpdateRecord", g_modName)
 		End Try
 		
 	End Function
@@ -421,7 +421,7 @@ Partial Public Class bInwardClearingFile
 			InsertUpdateRecord = objData.InsertUpdateRecord(dt)
 			
 		Catch excp As Exception
-			Throw VSTLError(excp, "InsertUpdateRecord", g_modName)
+			Throw LANVOVEXError(excp, "InsertUpdateRecord", g_modName)
 		End Try
 		
 	End Function
@@ -437,7 +437,7 @@ Partial Public Class bInwardClearingFile
 			GetList = objData.GetList(lngClgId)
 			
 		Catch excp As Exception
-			Throw VSTLError(excp, "GetList", g_modName)
+			Throw LANVOVEXError(excp, "GetList", g_modName)
 		End Try
 		
 	End Function
@@ -453,7 +453,7 @@ Partial Public Class bInwardClearingFile
 			GetList = objData.GetList(lngClgId, Status)
 			
 		Catch excp As Exception
-			Throw VSTLError(excp, "GetList", g_modName)
+			Throw LANVOVEXError(excp, "GetList", g_modName)
 		End Try
 		
 	End Function
@@ -473,7 +473,7 @@ Partial Public Class bInwardClearingFile
 			GetRecordForChequeNo = objData.GetRecordForChequeNo(lngClgId, ChequeNo, CityCode, SelfBankClg, SelfBrClg)
 			
 		Catch excp As Exception
-			Throw VSTLError(excp, "GetRecordForChequeNo", g_modName)
+			Throw LANVOVEXError(excp, "GetRecordForChequeNo", g_modName)
 		End Try
 		
 	End Function
@@ -494,7 +494,7 @@ Partial Public Class bInwardClearingFile
 			objData = Nothing
 			
 		Catch excp As Exception
-			Throw VSTLError(excp, "UpdateAcNo", g_modName)
+			Throw LANVOVEXError(excp, "UpdateAcNo", g_modName)
 		End Try
 		
 		UpdateAcNo = RetVal
@@ -514,7 +514,7 @@ Partial Public Class bInwardClearingFile
 			GetPendingChqList = objData.GetPendingChqList(lngClgId, CityCode, SelfBankClg, SelfBrClg)
 			
 		Catch excp As Exception
-			Throw VSTLError(excp, "GetPendingChqList", g_modName)
+			Throw LANVOVEXError(excp, "GetPendingChqList", g_modName)
 		End Try
 		
 	End Function

@@ -4,7 +4,7 @@ Imports Solroza.Banking.CBS.Enums.EnumClass
 Partial Public Class bInwardClgDataForBranch
 	Inherits BusinessCommon
 	''' <summary>
-	''' Module name passed to VSTLError for errors raised in this class.
+	''' Module name passed to LANVOVEXError for errors raised in this class.
 	''' </summary>
 	Private Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bInwardClgDataForBranch"
 	
@@ -133,7 +133,7 @@ Partial Public Class bInwardClgDataForBranch
 			Status = IIf(IsDBNull(rsMain.Rows(0).Item("Status")), 0, rsMain.Rows(0).Item("Status"))
 			
 		Catch excp As Exception
-			Throw VSTLError(excp, "FillProperties", g_modName)
+			Throw LANVOVEXError(excp, "FillProperties", g_modName)
 		End Try
 		
 	End Sub
@@ -159,7 +159,7 @@ Partial Public Class bInwardClgDataForBranch
 			dr.Item("Status") = Status
 			
 		Catch excp As Exception
-			Throw VSTLError(excp, "FillRs", g_modName)
+			Throw LANVOVEXError(excp, "FillRs", g_modName)
 		End Try
 		
 	End Sub
@@ -176,14 +176,14 @@ Partial Public Class bInwardClgDataForBranch
 			rsMain = objData.GetRecord(lgAuto, lgBranchCode)
 			
 			' No matching row gives the default result False. A Nothing table fails here and is
-			' rethrown through VSTLError.
+			' rethrown through LANVOVEXError.
 			If rsMain.Rows.Count > 0 Then
 				FillProperties()
 				GetRecord = True
 			End If
 			
 		Catch excp As Exception
-			Throw VSTLError(excp, "GetRecord", g_modName)
+			Throw LANVOVEXError(excp, "GetRecord", g_modName)
 		Finally
 			objData = Nothing
 		End Try
@@ -219,7 +219,7 @@ Partial Public Class bInwardClgDataForBranch
 			objData = Nothing
 			
 		Catch excp As Exception
-			Throw VSTLError(excp, "InsertUpdateRecord", g_modName)
+			Throw LANVOVEXError(excp, "InsertUpdateRecord", g_modName)
 		Finally
 			objData = Nothing
 		End Try

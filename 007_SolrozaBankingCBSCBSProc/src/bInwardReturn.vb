@@ -81,7 +81,7 @@ Public Class bInwardReturn
             GetRecord = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, cSubName, g_modName)
+            Throw LANVOVEXError(ex, cSubName, g_modName)
 
         End Try
     End Function
@@ -116,7 +116,7 @@ Public Class bInwardReturn
             InsertUpdateRecord = blnReturn
 
         Catch ex As Exception
-            Throw VSTLError(ex, cSubName, g_modName)
+            Throw LANVOVEXError(ex, cSubName, g_modName)
 
         Finally
             obj = Nothing
@@ -140,7 +140,7 @@ Public Class bInwardReturn
             GetListToMergeInToOwdClg = rsTemp
 
         Catch ex As Exception
-            Throw VSTLError(ex, cSubName, g_modName)
+            Throw LANVOVEXError(ex, cSubName, g_modName)
 
         Finally
             obj = Nothing
@@ -162,7 +162,7 @@ Public Class bInwardReturn
             NoofTimesChequeReturned = obj.NoofTimesChequeReturned(lgChqNo, dblAcNo)
 
         Catch ex As Exception
-            Throw VSTLError(ex, cSubName, g_modName)
+            Throw LANVOVEXError(ex, cSubName, g_modName)
 
         Finally
             obj = Nothing
@@ -179,7 +179,7 @@ Public Class bInwardReturn
             Dim objData As New dInwardReturn()
             Return objData.GetListForView(pInwardOrOutward, pBranchCode, pAcNo, pFromTrnDate, pToTrnDate, blnIsClearintThroughServiceBranch)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForView", g_modName)
+            Throw LANVOVEXError(ex, "GetListForView", g_modName)
         End Try
     End Function
 
@@ -189,7 +189,7 @@ Public Class bInwardReturn
             Dim objData As New dInwardReturn()
             Return objData.GetRecordForDisplay(pInwardOrOutward, pBranchCode, pAuto, pTrnDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForDisplay", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordForDisplay", g_modName)
         End Try
     End Function
 
@@ -199,7 +199,7 @@ Public Class bInwardReturn
         Try
 
             ' Reads only row 0, so the table must hold at least one row. An empty table makes
-            ' Rows(0) throw, and the error is rethrown through VSTLError. Under Option Strict Off,
+            ' Rows(0) throw, and the error is rethrown through LANVOVEXError. Under Option Strict Off,
             ' IIf's Object result is converted to each property's type. A stored value outside
             ' that type's range, for example above 32767 for a Short reason, throws.
             Auto_Renamed = IIf(IsDBNull(rsMain.Rows(0)("Auto")) = True, 0, rsMain.Rows(0)("Auto"))
@@ -238,7 +238,7 @@ Public Class bInwardReturn
             ClearBalance = IIf(IsDBNull(rsMain.Rows(0)("ClearBalance")) = True, 0, rsMain.Rows(0)("ClearBalance"))
 
         Catch ex As Exception
-            Throw VSTLError(ex, cSubName, g_modName)
+            Throw LANVOVEXError(ex, cSubName, g_modName)
 
         End Try
     End Sub
@@ -290,7 +290,7 @@ Public Class bInwardReturn
             dr("ClearBalance") = ClearBalance
 
         Catch ex As Exception
-            Throw VSTLError(ex, cSubName, g_modName)
+            Throw LANVOVEXError(ex, cSubName, g_modName)
 
         End Try
     End Sub

@@ -109,7 +109,7 @@ Public Class bJointNames
 
             Exit Sub
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
     Private Sub FillRs()
@@ -134,7 +134,7 @@ Public Class bJointNames
             dr("Status") = Status
             Exit Sub
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRS", g_modName)
+            Throw LANVOVEXError(ex, "FillRS", g_modName)
         End Try
     End Sub
 
@@ -153,7 +153,7 @@ Public Class bJointNames
             FillProperties()
             GetRecord = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             dbRecord = Nothing
         End Try
@@ -180,7 +180,7 @@ Public Class bJointNames
             FillProperties()
             dbRecord = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             dbRecord = Nothing
         End Try
@@ -199,7 +199,7 @@ Public Class bJointNames
             dbRecord = New dJointNames
             GetList = dbRecord.GetList(AcNo, lngSerial)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         Finally
             dbRecord = Nothing
         End Try
@@ -218,7 +218,7 @@ Public Class bJointNames
             dbRecord = New dJointNames
             Return dbRecord.RemoveContents(AcnoID, lngSerial)
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveContents", g_modName)
+            Throw LANVOVEXError(ex, "RemoveContents", g_modName)
         Finally
             dbRecord = Nothing
         End Try
@@ -229,7 +229,7 @@ Public Class bJointNames
             dbRecord = New dJointNames
             DeleteRecord = dbRecord.DeleteRecord(pBranchCode, lgAuto)
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteRecord", g_modName)
+            Throw LANVOVEXError(ex, "DeleteRecord", g_modName)
         Finally
             dbRecord = Nothing
         End Try
@@ -249,7 +249,7 @@ Public Class bJointNames
             GetListOfAcByCustNo = Nothing
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListOfAcByCustNo", g_modName)
+            Throw LANVOVEXError(ex, "GetListOfAcByCustNo", g_modName)
         Finally
             rsTmp = Nothing
             dbRecord = Nothing
@@ -294,7 +294,7 @@ Public Class bJointNames
             ' nothing matched.
             ReverseJointDetails = True
         Catch ex As Exception
-            Throw VSTLError(ex, "ReverseJointDetails", g_modName)
+            Throw LANVOVEXError(ex, "ReverseJointDetails", g_modName)
         Finally
             dbRecord = Nothing
         End Try
@@ -309,7 +309,7 @@ Public Class bJointNames
             GetValidJointList = rsTmp
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetValidJointList", g_modName)
+            Throw LANVOVEXError(ex, "GetValidJointList", g_modName)
         Finally
             rsTmp = Nothing
             dbRecord = Nothing
@@ -329,7 +329,7 @@ Public Class bJointNames
             GetValidJointDetails = Nothing
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetValidJointDetails", g_modName)
+            Throw LANVOVEXError(ex, "GetValidJointDetails", g_modName)
         Finally
             rsTmp = Nothing
             dbRecord = Nothing

@@ -28,7 +28,7 @@ Public Class bJointNamesColl
                 Item = CType(mcolJointNames.Item(Index), bJointNames)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "Item", g_modName)
+            Throw LANVOVEXError(ex, "Item", g_modName)
         End Try
     End Function
 
@@ -39,7 +39,7 @@ Public Class bJointNamesColl
             Call mcolJointNames.Remove(Index)
             Delete = True
         Catch ex As Exception
-            Throw VSTLError(ex, "Delete", g_modName)
+            Throw LANVOVEXError(ex, "Delete", g_modName)
         End Try
     End Function
     Public Function Add(ByVal pBranchCode As Integer, ByVal pAcNo As Double, ByVal pName As Object, _
@@ -70,7 +70,7 @@ Public Class bJointNamesColl
             End With
             Add = True
         Catch ex As Exception
-            Throw VSTLError(ex, "Add", g_modName)
+            Throw LANVOVEXError(ex, "Add", g_modName)
         End Try
 
     End Function
@@ -99,7 +99,7 @@ Public Class bJointNamesColl
                 Call FillCollection(dt)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Sub
     Private Sub FillCollection(ByRef dt As DataTable)
@@ -127,7 +127,7 @@ Public Class bJointNamesColl
 
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "FillCollection", g_modName)
+            Throw LANVOVEXError(ex, "FillCollection", g_modName)
         End Try
     End Sub
     Public Sub RemoveContents()
@@ -143,7 +143,7 @@ Public Class bJointNamesColl
 
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveContents", g_modName)
+            Throw LANVOVEXError(ex, "RemoveContents", g_modName)
         End Try
     End Sub
     Public Function Save(ByRef intAddEdit As AcAddEditEnum) As Boolean
@@ -248,7 +248,7 @@ Public Class bJointNamesColl
             ' again.
             RecordChanges = False
         Catch ex As Exception
-            Throw VSTLError(ex, "Save", g_modName)
+            Throw LANVOVEXError(ex, "Save", g_modName)
         Finally
             objJN = Nothing
             clsJointNamesColl = Nothing
@@ -306,7 +306,7 @@ Public Class bJointNamesColl
             Next
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
 
         Finally
             objCust = Nothing

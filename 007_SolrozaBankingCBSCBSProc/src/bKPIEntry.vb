@@ -155,7 +155,7 @@ Public Class bKPIEntry
 			End With
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "FillProperties", gModuleName)
+			Throw LANVOVEXError(ex, "FillProperties", gModuleName)
 		End Try
 		
 	End Sub
@@ -187,7 +187,7 @@ Public Class bKPIEntry
 			Exit Sub
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "FillRs", gModuleName)
+			Throw LANVOVEXError(ex, "FillRs", gModuleName)
 		End Try
 		
 	End Sub
@@ -211,7 +211,7 @@ Public Class bKPIEntry
 			End If
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetRecord", gModuleName)
+			Throw LANVOVEXError(ex, "GetRecord", gModuleName)
 		Finally
 			lvarCBSData = Nothing
 		End Try
@@ -260,7 +260,7 @@ Public Class bKPIEntry
 			Return lvarResult
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+			Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 		Finally
 			lvarCBSData = Nothing
 		End Try
@@ -278,7 +278,7 @@ Public Class bKPIEntry
 			Return lvarResult
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+			Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 		Finally
 			lvarCBSData = Nothing
 		End Try
@@ -291,7 +291,7 @@ Public Class bKPIEntry
 			lvarCBSData = New dKPIEntry
 			Return lvarCBSData.GetList(KPIMstCode)
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetList", gModuleName)
+			Throw LANVOVEXError(ex, "GetList", gModuleName)
 		Finally
 			lvarCBSData = Nothing
 		End Try
@@ -305,7 +305,7 @@ Public Class bKPIEntry
 			lvarCBSData = New dKPIEntry
 			Return lvarCBSData.GetNextCode()
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetNextCode", gModuleName)
+			Throw LANVOVEXError(ex, "GetNextCode", gModuleName)
 		Finally
 			lvarCBSData = Nothing
 		End Try
@@ -322,7 +322,7 @@ Public Class bKPIEntry
 			lvarCBSData = Nothing
 			Return lvarResult
 		Catch ex As Exception
-			Throw VSTLError(ex, "DeleteKPIMstCode", gModuleName)
+			Throw LANVOVEXError(ex, "DeleteKPIMstCode", gModuleName)
 		Finally
 			lvarCBSData = Nothing
 		End Try
@@ -389,7 +389,7 @@ Public Class bKPIEntry
 			Exit Sub
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "RecordChanges", gModuleName)
+			Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
 		End Try
 		
 	End Sub

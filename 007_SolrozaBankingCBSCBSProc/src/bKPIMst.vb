@@ -121,7 +121,7 @@ Public Class bKPIMst
                     EntryOpr = IIf(IsDBNull(.Item("EntryOpr")), 0, .Item("EntryOpr"))
                     EntryNode = IIf(IsDBNull(.Item("EntryNode")), 0, .Item("EntryNode"))
                 Catch ex As Exception
-                    Throw VSTLError(ex, "FillProperties", gModuleName)
+                    Throw LANVOVEXError(ex, "FillProperties", gModuleName)
                 End Try
             End With
         End If
@@ -145,12 +145,12 @@ Public Class bKPIMst
                 .Item("EntryNode") = IIf(EntryNode = 0, System.DBNull.Value, EntryNode)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     ''' <summary>
     ''' A missing record returns False and sets ErrorStr. Any other failure is rethrown through
-    ''' VSTLError.
+    ''' LANVOVEXError.
     ''' </summary>
     Public Function GetRecord(ByVal pCode As Integer) As Boolean
         Try
@@ -162,7 +162,7 @@ Public Class bKPIMst
             FillProperties()
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByVal UpdateMode As Enums.EnumClass.DataUpdateEnum) As Boolean
@@ -197,14 +197,14 @@ Public Class bKPIMst
                                 EntryOpr, EntryOpr, 1, EntryNode, Code, 0, Nothing, Nothing, 0)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     Public Function GetList() As DataTable
         Try
             GetList = objData.GetList
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
     'Write changes in the ChangeHistory Table
@@ -245,7 +245,7 @@ Public Class bKPIMst
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
     End Sub
 End Class

@@ -12,7 +12,7 @@ Imports Solroza.Banking.CBS.Enums.EnumClass
 Public Class bKYCDetails
     Inherits BusinessCommon
     ''' <summary>
-    ''' Passed to VSTLError so that rethrown errors name this class.
+    ''' Passed to LANVOVEXError so that rethrown errors name this class.
     ''' </summary>
     Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bKYCDetails"
 
@@ -453,7 +453,7 @@ Public Class bKYCDetails
         Try
             With rsMain
                 ' Row 0 must exist; with no row the index fails and the error is rethrown
-                ' through VSTLError. Each NULL becomes 0 or an empty string, the reverse of
+                ' through LANVOVEXError. Each NULL becomes 0 or an empty string, the reverse of
                 ' the mapping in FillRs. With Option Strict Off, the Object from IIf is
                 ' converted to the field's type at run time. A stored value that does not fit,
                 ' such as 40000 for a Short field, raises an error here.
@@ -501,7 +501,7 @@ Public Class bKYCDetails
                 mvarIncomeEarner = IIf(IsDBNull(.Rows(0).Item("IncomeEarner")), "", .Rows(0).Item("IncomeEarner"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -568,7 +568,7 @@ Public Class bKYCDetails
                 .Rows(0).Item("IncomeEarner") = IncomeEarner
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -588,7 +588,7 @@ Public Class bKYCDetails
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -601,7 +601,7 @@ Public Class bKYCDetails
         Try
             IsValidCustomer = GetRecord(lgCustCd)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -638,7 +638,7 @@ Public Class bKYCDetails
             ' GetRecord.
             If InsertUpdateRecord = True Then FillProperties()
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -833,7 +833,7 @@ Public Class bKYCDetails
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         Finally
             objRunningNos = Nothing
             objChange = Nothing
@@ -885,7 +885,7 @@ Public Class bKYCDetails
                 Next
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "ReverseKYCDetails", gModuleName)
+            Throw LANVOVEXError(ex, "ReverseKYCDetails", gModuleName)
         Finally
             objData = Nothing
         End Try

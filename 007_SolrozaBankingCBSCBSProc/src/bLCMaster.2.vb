@@ -126,7 +126,7 @@ Partial Public Class bLCMaster : Inherits BusinessCommon
         Catch ex As Exception
             ' Any failure, including an empty table or a missing column, is wrapped with the
             ' method name and gModuleName. Fields set before the failure keep their new values.
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 End Class

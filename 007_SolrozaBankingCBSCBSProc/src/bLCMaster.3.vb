@@ -151,7 +151,7 @@ Partial Public Class bLCMaster
         Catch ex As Exception
             ' Wrapped with the method and module name so the caller can tell where the failure
             ' came from.
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -172,7 +172,7 @@ Partial Public Class bLCMaster
             lDLcMaster = Nothing
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -230,7 +230,7 @@ Partial Public Class bLCMaster
             lDLCMaster = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -240,7 +240,7 @@ Partial Public Class bLCMaster
         Try
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         End Try
     End Function
 
@@ -254,7 +254,7 @@ Partial Public Class bLCMaster
             GetAcAlpha_Name_Currency_WithBalance = lLCmaster.GetAcAlpha_Name_Currency_WithBalance(pAcno, poutAcAlpha, poutName, poutCurrency, pClearBalance, depositNo)
             lLCmaster = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcAlpha_Name_Currency_WithBalance", gModuleName)
+            Throw LANVOVEXError(ex, "GetAcAlpha_Name_Currency_WithBalance", gModuleName)
         End Try
     End Function
 
@@ -268,7 +268,7 @@ Partial Public Class bLCMaster
             GetAmendNo = lLCmaster.GetAmendNo(pAcno)
             lLCmaster = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAmendNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetAmendNo", gModuleName)
         End Try
     End Function
 End Class

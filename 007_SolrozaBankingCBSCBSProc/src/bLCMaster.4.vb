@@ -16,7 +16,7 @@ Partial Public Class bLCMaster
             aDaLCMaster = New Solroza.Banking.CBS.CBSData.dLCMaster
             GetAmendTable = aDaLCMaster.GetAmendTable()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAmendTable", gModuleName)
+            Throw LANVOVEXError(ex, "GetAmendTable", gModuleName)
         Finally
             aDaLCMaster = Nothing
         End Try
@@ -28,7 +28,7 @@ Partial Public Class bLCMaster
             aDaLCMaster = New Solroza.Banking.CBS.CBSData.dLCMaster
             GetUnAuthoriseRecordList = aDaLCMaster.GetUnAuthoriseRecordList(pModuleId)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthoriseRecordList", gModuleName)
+            Throw LANVOVEXError(ex, "GetUnAuthoriseRecordList", gModuleName)
         Finally
             aDaLCMaster = Nothing
         End Try
@@ -37,7 +37,7 @@ Partial Public Class bLCMaster
     ''' <summary>
     ''' Authorises one LC record. Returns True only when every step succeeds. A balance shortfall
     ''' returns False with mErrorStr set, and a failed posting or PassRecord1 returns False with
-    ''' whatever VoucherPosting left in mErrorStr. Exceptions are wrapped by VSTLError and rethrown.
+    ''' whatever VoucherPosting left in mErrorStr. Exceptions are wrapped by LANVOVEXError and rethrown.
     ''' </summary>
     Public Function PassRecord(ByVal pBranchId As Integer, ByVal pLcNo As Double, ByVal pModuleId As LC_Module_Type, ByVal pSupervisor As Integer, _
                             ByVal pAuthoDate As Object, ByVal pAuthoNode As Integer, ByRef mErrorStr As String) As Boolean
@@ -210,7 +210,7 @@ Partial Public Class bLCMaster
             End If
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "PassRecord", gModuleName)
+            Throw LANVOVEXError(ex, "PassRecord", gModuleName)
         Finally
             aDaLCMaster = Nothing
             aBACcountfreeze = Nothing

@@ -81,7 +81,7 @@ Partial Public Class bLCMaster
             End With
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "VoucherGeneration", gModuleName)
+            Throw LANVOVEXError(ex, "VoucherGeneration", gModuleName)
         End Try
 
     End Function
@@ -92,7 +92,7 @@ Partial Public Class bLCMaster
             lcdata = New dLCMaster
             Return lcdata.RejectRecord(pLcNo, pModuleId, pSupervisor, pAuthoDate, pAuthoNode)
         Catch ex As Exception
-            Throw VSTLError(ex, "RejectRecord", gModuleName)
+            Throw LANVOVEXError(ex, "RejectRecord", gModuleName)
         Finally
             lcdata = Nothing
         End Try
@@ -104,7 +104,7 @@ Partial Public Class bLCMaster
             Return lcdata.CheckLCLimit(pLcNo, pLimitAcNo, pLimitNo, pAmount, pModuleId, pTrnType)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckLCLimit", gModuleName)
+            Throw LANVOVEXError(ex, "CheckLCLimit", gModuleName)
         Finally
             lcdata = Nothing
         End Try
@@ -115,7 +115,7 @@ Partial Public Class bLCMaster
             lcdata = New dLCMaster
             Return lcdata.UpdateCBSLimit(pLcNo, pLimitAcNo, pLimitNo, pAmount, pTrnType, pModuleId)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateCBSLimit", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateCBSLimit", gModuleName)
         Finally
             lcdata = Nothing
         End Try

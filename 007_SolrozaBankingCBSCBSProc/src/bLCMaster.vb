@@ -10,7 +10,7 @@ Imports System.Transactions
 Imports iCBSApplication
 Imports Microsoft.VisualBasic.Compatibility
 Partial Public Class bLCMaster
-	Inherits Solroza.Banking.CBS.DataEngine.BusinessCommon
+	Inherits Solroza.Banking.CBS.CBSProc.BusinessCommon
 
 	Public mLcControl As bLCMaster
 	Public ErrorStr As String

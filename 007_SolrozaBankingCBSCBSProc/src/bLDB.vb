@@ -118,7 +118,7 @@ Public Class bLDB
         Try
 
             ' Code is Int16, so a stored code outside -32768 to 32767 fails the conversion and is
-            ' rethrown through VSTLError.
+            ' rethrown through LANVOVEXError.
             Code = CType(IIf(IsDBNull(rsMainRow.Item("Code")) = True, 0, rsMainRow.Item("Code")), Int16)
 
             Descr = CType((IIf(IsDBNull(rsMainRow.Item("Descr")) = True, "", rsMainRow.Item("Descr"))), String)
@@ -138,7 +138,7 @@ Public Class bLDB
             End Select
 
         Catch myError As Exception
-            Throw VSTLError(myError, cProcName, gModuleName)
+            Throw LANVOVEXError(myError, cProcName, gModuleName)
         End Try
     End Sub
 
@@ -236,7 +236,7 @@ Public Class bLDB
                 rsMain.Rows.Add(rsMainRow)
             End If
         Catch myError As Exception
-            Throw VSTLError(myError, cProcName, gModuleName)
+            Throw LANVOVEXError(myError, cProcName, gModuleName)
         End Try
     End Sub
 
@@ -252,7 +252,7 @@ Public Class bLDB
             result = dLDB.GetList(Order, LDBCode)
             Return result
         Catch myError As Exception
-            Throw VSTLError(myError, cProcName, gModuleName)
+            Throw LANVOVEXError(myError, cProcName, gModuleName)
         Finally
             result = Nothing
             dLDB = Nothing
@@ -280,7 +280,7 @@ Public Class bLDB
             End If
             dLDB = Nothing
         Catch myError As Exception
-            Throw VSTLError(myError, cProcName, gModuleName)
+            Throw LANVOVEXError(myError, cProcName, gModuleName)
         End Try
     End Function
 
@@ -303,7 +303,7 @@ Public Class bLDB
             End If
             dLDB = Nothing
         Catch myError As Exception
-            Throw VSTLError(myError, cProcName, gModuleName)
+            Throw LANVOVEXError(myError, cProcName, gModuleName)
         End Try
     End Function
 
@@ -338,7 +338,7 @@ Public Class bLDB
             dblDB = Nothing
 
         Catch myError As Exception
-            Throw VSTLError(myError, cProcName, gModuleName)
+            Throw LANVOVEXError(myError, cProcName, gModuleName)
         End Try
     End Function
 
@@ -356,7 +356,7 @@ Public Class bLDB
             GetAutoNo = dLDB.GetAutoNo(LDBCode)
 
         Catch myError As Exception
-            Throw VSTLError(myError, cProcName, gModuleName)
+            Throw LANVOVEXError(myError, cProcName, gModuleName)
         Finally
             dLDB = Nothing
         End Try

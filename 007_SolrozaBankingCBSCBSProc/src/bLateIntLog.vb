@@ -221,7 +221,7 @@ Public Class bLateIntLog
             mvarBusObj = Nothing
             Return blnReturn
         Catch exp As Exception
-            Throw VSTLError(exp, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(exp, "InsertUpdateRecord", g_modName)
         Finally
             mvarBusObj = Nothing
         End Try

@@ -5,7 +5,7 @@ Partial Public Class bLcControl
     Inherits BusinessCommon
 
     ''' <summary>
-    ''' VSTLError receives this name with the method name, so rethrown errors show which class and
+    ''' LANVOVEXError receives this name with the method name, so rethrown errors show which class and
     ''' method failed.
     ''' </summary>
     Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bLcControl"
@@ -225,7 +225,7 @@ Partial Public Class bLcControl
                 ServicePatternNo = IIf(IsDBNull(.Rows(0).Item("ServicePatternNo")), 0, .Rows(0).Item("ServicePatternNo"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
 
     End Sub
@@ -252,7 +252,7 @@ Partial Public Class bLcControl
                 .Rows(0).Item("ServicePatternNo") = ServicePatternNo
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
 
     End Sub
@@ -281,7 +281,7 @@ Partial Public Class bLcControl
             vDCLc = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
 
     End Function
@@ -329,7 +329,7 @@ Partial Public Class bLcControl
             InsertUpdateRecord = vIsSuccess
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
 
     End Function
@@ -451,14 +451,14 @@ Partial Public Class bLcControl
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
 
     End Sub
 
     ''' <summary>
     ''' Returns the commission pattern list for the given pattern type. Any failure is rethrown
-    ''' through VSTLError.
+    ''' through LANVOVEXError.
     ''' </summary>
     Private Function fGetCommiPostReturnList(ByVal pValueType As ChargesPatternIdEnum) As Object
 
@@ -466,7 +466,7 @@ Partial Public Class bLcControl
             Dim vCommission As New bCommission
             fGetCommiPostReturnList = vCommission.GetPatternList(pValueType)
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetCommiPostReturnList", gModuleName)
+            Throw LANVOVEXError(ex, "fGetCommiPostReturnList", gModuleName)
         End Try
 
     End Function
@@ -478,7 +478,7 @@ Partial Public Class bLcControl
         Try
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         End Try
 
     End Function
@@ -491,7 +491,7 @@ Partial Public Class bLcControl
             Dim objDC As New dLcControl
             GetCurrencyTable = objDC.GetCurrencyTable()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCurrencyTable", gModuleName)
+            Throw LANVOVEXError(ex, "GetCurrencyTable", gModuleName)
         End Try
     End Function
 End Class

@@ -357,7 +357,7 @@ Public Class bLegacyBalance
             dr("AuthoNode") = IIf(AuthoNode = 0, DBNull.Value, AuthoNode)
             dr("Authorised") = IIf(Authorised = 0, DBNull.Value, Authorised)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
 
     End Sub
@@ -389,7 +389,7 @@ Public Class bLegacyBalance
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, mProcName, g_modName)
+            Throw LANVOVEXError(ex, mProcName, g_modName)
         Finally
             dbRecord = Nothing
         End Try
@@ -433,7 +433,7 @@ Public Class bLegacyBalance
             ret = dbRecord.InsertUpdateRecord(rsMain)
             InsertUpdateRecord = ret
         Catch ex As Exception
-            Throw VSTLError(ex, mProcName, g_modName)
+            Throw LANVOVEXError(ex, mProcName, g_modName)
         Finally
             dbRecord = Nothing
         End Try
@@ -453,7 +453,7 @@ Public Class bLegacyBalance
             GetListForAuthorisation = dbRecord.GetListForAuthorisation(pBranchCode)
 
         Catch ex As Exception
-            Throw VSTLError(ex, mProcName, g_modName)
+            Throw LANVOVEXError(ex, mProcName, g_modName)
         Finally
             dbRecord = Nothing
         End Try
@@ -479,7 +479,7 @@ Public Class bLegacyBalance
             GetListForExport = dbRecord.GetListForExport(pBranchCode, pDate)
 
         Catch ex As Exception
-            Throw VSTLError(ex, mProcName, g_modName)
+            Throw LANVOVEXError(ex, mProcName, g_modName)
         Finally
             dbRecord = Nothing
         End Try

@@ -496,7 +496,7 @@ Public Class bLien
                 IntFromLien = IIf(IsDBNull(.Item("IntFromLien")), 0, .Item("IntFromLien"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -553,7 +553,7 @@ Public Class bLien
                 .Item("IntFromLien") = IntFromLien
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
     ''' <summary>
@@ -583,7 +583,7 @@ Public Class bLien
                 IsValidRefAcno()
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             lvarData = Nothing
         End Try
@@ -615,7 +615,7 @@ Public Class bLien
 
             lvarData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordAcno", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordAcno", g_modName)
         Finally
             lvarData = Nothing
         End Try
@@ -636,7 +636,7 @@ Public Class bLien
             lvarData = Nothing
             GetList = rsTmp
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         Finally
             rsTmp = Nothing
             lvarData = Nothing
@@ -707,7 +707,7 @@ Public Class bLien
 
             InsertUpdateRecord = Result
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             lvarData = Nothing
         End Try
@@ -840,7 +840,7 @@ Public Class bLien
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidAccount", g_modName)
+            Throw LANVOVEXError(ex, "IsValidAccount", g_modName)
         Finally
             clAcnt = Nothing
         End Try
@@ -860,7 +860,7 @@ Public Class bLien
                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1011") & "|"
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckExistingRefAc", g_modName)
+            Throw LANVOVEXError(ex, "CheckExistingRefAc", g_modName)
         Finally
             lvarData = Nothing
         End Try
@@ -958,7 +958,7 @@ Public Class bLien
             clDep = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
         End Try
     End Function
 
@@ -1038,7 +1038,7 @@ Public Class bLien
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidRefAcno", g_modName)
+            Throw LANVOVEXError(ex, "IsValidRefAcno", g_modName)
         Finally
             clAcnt = Nothing
         End Try
@@ -1054,7 +1054,7 @@ Public Class bLien
             lvarData = Nothing
             GetDeleted_ReversalList = rsTmp
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDeleted_ReversalList", g_modName)
+            Throw LANVOVEXError(ex, "GetDeleted_ReversalList", g_modName)
         Finally
             lvarData = Nothing
             rsTmp = Nothing
@@ -1223,7 +1223,7 @@ Public Class bLien
         Catch ex As Exception
             blnPass = False
             blnReject = False
-            Throw VSTLError(ex, "Pass", g_modName)
+            Throw LANVOVEXError(ex, "Pass", g_modName)
         Finally
             clAcnt = Nothing
             clnewDep = Nothing
@@ -1305,7 +1305,7 @@ Public Class bLien
         Catch ex As Exception
             blnPass = False
             blnReject = False
-            Throw VSTLError(ex, "Reject", g_modName)
+            Throw LANVOVEXError(ex, "Reject", g_modName)
         Finally
             clChangeHistory = Nothing
             lclsMisc = Nothing
@@ -1324,7 +1324,7 @@ Public Class bLien
             rsTmp = lvarData.GetAuthorisedList(dAcno, SerialNumber)
             If rsTmp.Rows.Count > 0 Then GetAuthorisedList = rsTmp Else GetAuthorisedList = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAuthorisedList", g_modName)
+            Throw LANVOVEXError(ex, "GetAuthorisedList", g_modName)
         Finally
             rsTmp = Nothing
             lvarData = Nothing
@@ -1356,7 +1356,7 @@ Public Class bLien
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetValidLienAmount", g_modName)
+            Throw LANVOVEXError(ex, "GetValidLienAmount", g_modName)
         Finally
             clAcnt = Nothing
         End Try
@@ -1369,7 +1369,7 @@ Public Class bLien
             lvarData = New dLien
             GetTotalLienCancelledAmt = lvarData.GetTotalLienCancelledAmt(dblAcNo, DepositNumber)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTotalLienCancelledAmt", g_modName)
+            Throw LANVOVEXError(ex, "GetTotalLienCancelledAmt", g_modName)
         Finally
             lvarData = Nothing
         End Try
@@ -1382,7 +1382,7 @@ Public Class bLien
             lvarData = New dLien
             GetTotalLienAmount = lvarData.GetTotalLienAmount(dblAcNo, DepositNumber)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTotalLienAmount", g_modName)
+            Throw LANVOVEXError(ex, "GetTotalLienAmount", g_modName)
         Finally
             lvarData = Nothing
         End Try
@@ -1402,7 +1402,7 @@ Public Class bLien
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidLien", g_modName)
+            Throw LANVOVEXError(ex, "IsValidLien", g_modName)
         End Try
     End Function
 
@@ -1410,7 +1410,7 @@ Public Class bLien
         Try
             SaveAll = True
         Catch ex As Exception
-            Throw VSTLError(ex, "SaveAll", g_modName)
+            Throw LANVOVEXError(ex, "SaveAll", g_modName)
         End Try
     End Function
 
@@ -1464,7 +1464,7 @@ Public Class bLien
             CorrectionBatchNo = 0
             RecordChanges = True
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", g_modName)
+            Throw LANVOVEXError(ex, "RecordChanges", g_modName)
         Finally
             clChange = Nothing
             clRunNum = Nothing
@@ -1499,7 +1499,7 @@ Public Class bLien
                 Next
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateOldValuesByRejection", g_modName)
+            Throw LANVOVEXError(ex, "UpdateOldValuesByRejection", g_modName)
         Finally
             lvarData = Nothing
             rsTmp = Nothing
@@ -1515,7 +1515,7 @@ Public Class bLien
             sModCode = clChangeHistory.GetTableCode("Lien")
             GetCorrectedListForAutho = clChangeHistory.GetCorrectedListByTableCode(pBranchId, sModCode, , , pAutoNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCorrectedListForAutho", g_modName)
+            Throw LANVOVEXError(ex, "GetCorrectedListForAutho", g_modName)
         Finally
             clChangeHistory = Nothing
         End Try
@@ -1532,7 +1532,7 @@ Public Class bLien
             clChgCalc = New bChargeCalc
             getLienNotingChg = clChgCalc.GetRunTimeChgForPatternSubPattern(AcNo, 1011, NotingPattern, NotingSubPattern, poutPLAcno, , , BranchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "getLienNotingChg", g_modName)
+            Throw LANVOVEXError(ex, "getLienNotingChg", g_modName)
         Finally
             clChgCalc = Nothing
         End Try
@@ -1592,7 +1592,7 @@ Public Class bLien
 
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateLienNotingChargesEntry", g_modName)
+            Throw LANVOVEXError(ex, "GenerateLienNotingChargesEntry", g_modName)
         Finally
             clsTrans = Nothing
             clChgCalc = Nothing
@@ -1604,7 +1604,7 @@ Public Class bLien
             lvarData = New dLien
             GetLienRefAcno_Name = lvarData.GetLienRefAcno_Name(pAcno, pDepNo, pOutLienAc, sOutAcName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLienRefAcno_Name", g_modName)
+            Throw LANVOVEXError(ex, "GetLienRefAcno_Name", g_modName)
         Finally
             lvarData = Nothing
         End Try
@@ -1619,7 +1619,7 @@ Public Class bLien
             rsTmp = lvarData.GetLienRefList(pAcno, pDepNo)
             GetLienRefList = rsTmp
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLienRefList", g_modName)
+            Throw LANVOVEXError(ex, "GetLienRefList", g_modName)
         Finally
             lvarData = Nothing
             rsTmp = Nothing
@@ -1637,7 +1637,7 @@ Public Class bLien
             rsTmp = lvarData.GetLienListFromRefAc(pAcno)
             If rsTmp.Rows.Count > 0 Then GetLienListFromRefAc = rsTmp Else GetLienListFromRefAc = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLienListFromRefAc", g_modName)
+            Throw LANVOVEXError(ex, "GetLienListFromRefAc", g_modName)
         Finally
             lvarData = Nothing
             rsTmp = Nothing
@@ -1652,7 +1652,7 @@ Public Class bLien
             If AcNo > 0 Then mvarAcnoName = gAccountName(AcNo)
             If LienForAccount > 0 Then mvarLienForAcnoName = gAccountName(LienForAccount)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillAcNameProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillAcNameProperties", g_modName)
         End Try
     End Function
 
@@ -1702,7 +1702,7 @@ Public Class bLien
 
             InsertUpdateRecordForCancellation = Result
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecordForCancellation", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecordForCancellation", g_modName)
         Finally
             lvarData = Nothing
         End Try
@@ -1791,7 +1791,7 @@ Public Class bLien
             'Voucher Generated
             clChgCal = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateLienChargesVoucher", g_modName)
+            Throw LANVOVEXError(ex, "GenerateLienChargesVoucher", g_modName)
         End Try
     End Function
 
@@ -1800,7 +1800,7 @@ Public Class bLien
         Try
             GetDepositAcnoFromRefAcno = lvarData.GetDepositAcnoFromRefAcno(pAcno, pScheme)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDepositAcnoFromRefAcno", g_modName)
+            Throw LANVOVEXError(ex, "GetDepositAcnoFromRefAcno", g_modName)
         Finally
             lvarData = Nothing
 

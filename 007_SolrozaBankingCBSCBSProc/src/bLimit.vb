@@ -535,7 +535,7 @@ Public Class bLimit
             ReceiptRef = CStr(IIf(IsDBNull(rsMain.Rows(0)("ReceiptRef")), "", rsMain.Rows(0)("ReceiptRef")))
             AuthorityNature = CStr(IIf(IsDBNull(rsMain.Rows(0)("AuthorityNature")), "", rsMain.Rows(0)("AuthorityNature")))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -597,7 +597,7 @@ Public Class bLimit
             dr("ReceiptRef") = IIf(ReceiptRef = "", DBNull.Value, ReceiptRef)
             dr("AuthorityNature") = IIf(AuthorityNature = "", DBNull.Value, AuthorityNature)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -607,7 +607,7 @@ Public Class bLimit
             oDlimit = New CBSData.dLimit
             GetList = oDlimit.GetList(Acno, pFieldName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         Finally
             oDlimit = Nothing
         End Try
@@ -627,7 +627,7 @@ Public Class bLimit
             End If
             GetLimitDetailsList = rtnString
         Catch exp As Exception
-            Throw VSTLError(exp, "GetLimitdetailsList", g_modName)
+            Throw LANVOVEXError(exp, "GetLimitdetailsList", g_modName)
         Finally
             oDlimit = Nothing
         End Try
@@ -658,7 +658,7 @@ Public Class bLimit
                 ErrorStr = GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0955") & "|"    'Record not found !!
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             oDlimit = Nothing
         End Try
@@ -789,7 +789,7 @@ LineError:
             InsertUpdateRecord = Done
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             oDlimit = Nothing
         End Try
@@ -834,7 +834,7 @@ LineError:
             MySecDtlsColl.GetRecords(pAcNo, pLimitNo, blnForUpdate, IsDummy)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordALL", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordALL", g_modName)
         Finally
             odLimit = Nothing
         End Try
@@ -969,7 +969,7 @@ LineError:
 
             mySecurityDetailsColl = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "AddSecurityDetails", g_modName)
+            Throw LANVOVEXError(ex, "AddSecurityDetails", g_modName)
         Finally
             mySecurityDetails = Nothing
             mInsuranceSlabDtls = Nothing
@@ -1003,7 +1003,7 @@ LineError:
 ExitProc:
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "InsReqd", g_modName)
+            Throw LANVOVEXError(ex, "InsReqd", g_modName)
         Finally
             bStat = Nothing
         End Try
@@ -1027,7 +1027,7 @@ ExitProc:
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "checkLimitSec_Nature", g_modName)
+            Throw LANVOVEXError(ex, "checkLimitSec_Nature", g_modName)
         Finally
             oDLimit = Nothing
         End Try
@@ -1061,7 +1061,7 @@ ExitProc:
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "foundInPool", g_modName)
+            Throw LANVOVEXError(ex, "foundInPool", g_modName)
         Finally
             oDLimit = Nothing
         End Try
@@ -1110,7 +1110,7 @@ CalculationDone:
             colDtls = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CalculateDP_StockBeforeInsert", g_modName)
+            Throw LANVOVEXError(ex, "CalculateDP_StockBeforeInsert", g_modName)
         End Try
 
     End Function
@@ -1131,7 +1131,7 @@ CalculationDone:
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -1252,7 +1252,7 @@ CalculationDone:
                 Me.CreditLineTitle = GetBankCrTitle(Me.Acno, Me.CustCreditLineNo)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidGeneral", g_modName)
+            Throw LANVOVEXError(ex, "IsValidGeneral", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -1330,7 +1330,7 @@ CalculationDone:
             oDSecurityDetails = Nothing
             oD = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "Pass", g_modName)
+            Throw LANVOVEXError(ex, "Pass", g_modName)
         Finally
             oDInsuranceMaster = Nothing
             oDSecurityDetails = Nothing
@@ -1397,7 +1397,7 @@ CalculationDone:
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Reject", g_modName)
+            Throw LANVOVEXError(ex, "Reject", g_modName)
         Finally
             oDInsuranceMaster = Nothing
             oDSecurityDetails = Nothing
@@ -1417,7 +1417,7 @@ CalculationDone:
             oDLimit = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteFromDummyTables", g_modName)
+            Throw LANVOVEXError(ex, "DeleteFromDummyTables", g_modName)
         Finally
             oDLimit = Nothing
         End Try
@@ -1469,7 +1469,7 @@ CalculationDone:
             End If
             crRtnMaxDrPower = GetMaxDrawingPowerToBeAlloted(dblAcNo, dtWorkDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidBranchAccount", g_modName)
+            Throw LANVOVEXError(ex, "IsValidBranchAccount", g_modName)
         Finally
         End Try
     End Function
@@ -1482,7 +1482,7 @@ CalculationDone:
             GetListForQuery = oDLimit.GetListForQuery(dAcno, vWorkingDate)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForQuery", g_modName)
+            Throw LANVOVEXError(ex, "GetListForQuery", g_modName)
         Finally
             oDLimit = Nothing
         End Try
@@ -1510,7 +1510,7 @@ CalculationDone:
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateAccounts", g_modName)
+            Throw LANVOVEXError(ex, "UpdateAccounts", g_modName)
         Finally
             oDAccounts = Nothing
             rsA = Nothing
@@ -1525,7 +1525,7 @@ CalculationDone:
             GetListForInspectionTrn = oDLimit.GetListForInspectionTrn(dblAcNo)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForInspectionTrn", g_modName)
+            Throw LANVOVEXError(ex, "GetListForInspectionTrn", g_modName)
         Finally
             oDLimit = Nothing
         End Try
@@ -1616,7 +1616,7 @@ CalculationDone:
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateCustomerCreditLine_PassRejEntry", g_modName)
+            Throw LANVOVEXError(ex, "UpdateCustomerCreditLine_PassRejEntry", g_modName)
         Finally
             rsCustCreditline = Nothing
             rsChangeHistory = Nothing
@@ -1732,7 +1732,7 @@ CalculationDone:
             End If
             UpdateCustomerSecurityLine = bolDone
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateCustomerSecurityLine", g_modName)
+            Throw LANVOVEXError(ex, "UpdateCustomerSecurityLine", g_modName)
         Finally
             oDChangeHistory = Nothing
             rsChangeHistory = Nothing
@@ -1748,7 +1748,7 @@ CalculationDone:
             GetDistSecurityListForChgReg = oDLimit.GetDistSecurityLstForChgReg(dblAcNo)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDistSecurityListForChgReg", g_modName)
+            Throw LANVOVEXError(ex, "GetDistSecurityListForChgReg", g_modName)
         Finally
             oDLimit = Nothing
         End Try
@@ -1766,7 +1766,7 @@ CalculationDone:
             Return oDFrozenLmt.GetFrozenLimitByAcno_Lmt(dblAcNo, intLmtNo, vWorkingDate)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFrozenLimit", g_modName)
+            Throw LANVOVEXError(ex, "GetFrozenLimit", g_modName)
         Finally
             vWorkingDate = Nothing
             oDFrozenLmt = Nothing
@@ -1794,7 +1794,7 @@ CalculationDone:
             Return oBCustSecurityLine.GetAvailableDrawingPower(lgCustNo, vWorkingDate)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMaxDrawingPowerToBeAlloted", g_modName)
+            Throw LANVOVEXError(ex, "GetMaxDrawingPowerToBeAlloted", g_modName)
         Finally
             oBCustSecurityLine = Nothing
             oDAccount = Nothing
@@ -1859,7 +1859,7 @@ CalculationDone:
 
             Loop While CDate(dtDueDate) <= CDate(dtYearDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateStockSchedule", g_modName)
+            Throw LANVOVEXError(ex, "GenerateStockSchedule", g_modName)
         Finally
             oBStockTrans = Nothing
             myBankParameters = Nothing
@@ -1964,7 +1964,7 @@ CalculationDone:
 Exitline:
 
         Catch ex As Exception
-            Throw VSTLError(ex, "isValidCustomerCreditLine", g_modName)
+            Throw LANVOVEXError(ex, "isValidCustomerCreditLine", g_modName)
         Finally
             oDAccount = Nothing
             oDCustomerCreditLine = Nothing
@@ -2003,7 +2003,7 @@ Exitline:
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "isValidCustSecLineAmount", g_modName)
+            Throw LANVOVEXError(ex, "isValidCustSecLineAmount", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -2039,7 +2039,7 @@ Exitline:
                 isCustCrLineExists = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "isCustCrLineExists", g_modName)
+            Throw LANVOVEXError(ex, "isCustCrLineExists", g_modName)
         Finally
             oDCustomerCreditLine = Nothing
             rsCustomerCreditLine = Nothing
@@ -2073,7 +2073,7 @@ Exitline:
                 ErrorStr = GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0171") & "|"      '"Account number not maintained |"
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidAccount", g_modName)
+            Throw LANVOVEXError(ex, "IsValidAccount", g_modName)
         Finally
             oBAcc = Nothing
         End Try
@@ -2093,7 +2093,7 @@ Exitline:
 
             Return strDescr
         Catch ex As Exception
-            Throw VSTLError(ex, "FillStatisticsDescr", g_modName)
+            Throw LANVOVEXError(ex, "FillStatisticsDescr", g_modName)
         Finally
             oBStatictics = Nothing
         End Try
@@ -2124,7 +2124,7 @@ Exitline:
             Return sCrLineTitle
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBankCrTitle", g_modName)
+            Throw LANVOVEXError(ex, "GetBankCrTitle", g_modName)
         Finally
             oBCustCrLine = Nothing
             oBBankCrLine = Nothing
@@ -2285,7 +2285,7 @@ Exitline:
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", g_modName)
+            Throw LANVOVEXError(ex, "RecordChanges", g_modName)
         Finally
             oBChangeHistory = Nothing
             oBRunningNumber = Nothing
@@ -2333,7 +2333,7 @@ Exitline:
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateLimitOldValuesByRejection", g_modName)
+            Throw LANVOVEXError(ex, "UpdateLimitOldValuesByRejection", g_modName)
         Finally
             oDChangeHistory = Nothing
             oDLienMaster = Nothing
@@ -2355,7 +2355,7 @@ Exitline:
                 getOldLimitAmt = 0
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "getOldLimitAmt", g_modName)
+            Throw LANVOVEXError(ex, "getOldLimitAmt", g_modName)
         Finally
             rsLimit = Nothing
             oDLimit = Nothing
@@ -2379,7 +2379,7 @@ Exitline:
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsCleanSecurity", g_modName)
+            Throw LANVOVEXError(ex, "IsCleanSecurity", g_modName)
         Finally
             oBStatictics = Nothing
         End Try
@@ -2400,7 +2400,7 @@ Exitline:
                 Result = oBCustCrLine.InsertUpdateRecord(DataUpdateEnum.UpdateMode)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateCustomerCrLineShadowValue ", g_modName)
+            Throw LANVOVEXError(ex, "UpdateCustomerCrLineShadowValue ", g_modName)
         Finally
             oBCustCrLine = Nothing
         End Try
@@ -2424,7 +2424,7 @@ Exitline:
             End If
             oBCustCrLine = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateCustCrLine_AuthoEntry", g_modName)
+            Throw LANVOVEXError(ex, "UpdateCustCrLine_AuthoEntry", g_modName)
         Finally
             oBCustCrLine = Nothing
 
@@ -2446,7 +2446,7 @@ Exitline:
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "isLimitAlreadyFreezed", g_modName)
+            Throw LANVOVEXError(ex, "isLimitAlreadyFreezed", g_modName)
         Finally
             oBFrozeLmt = Nothing
         End Try
@@ -2473,7 +2473,7 @@ Exitline:
                 MarkLimitAsCloseOnAcClosing = oDLimit.InsertUpdateRecord(rsP)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkLimitAsCloseOnAcClosing", g_modName)
+            Throw LANVOVEXError(ex, "MarkLimitAsCloseOnAcClosing", g_modName)
         Finally
             oDLimit = Nothing
             rsP = Nothing

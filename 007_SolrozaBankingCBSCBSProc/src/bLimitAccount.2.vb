@@ -101,7 +101,7 @@ Partial Public Class bLimitAccount
         Catch ex As Exception
             ' Wraps any failure with the method name and g_modName before rethrowing, so callers
             ' see where the load broke.
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 

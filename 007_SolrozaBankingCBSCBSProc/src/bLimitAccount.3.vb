@@ -124,7 +124,7 @@ Partial Public Class bLimitAccount : Inherits BusinessCommon
             dr.Item("ProcessingChgAmt") = mvarProcessingChgAmt
             dr.Item("ProcessingChgAcNo") = mvarProcessingChgAcNo
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRS", g_modName)
+            Throw LANVOVEXError(ex, "FillRS", g_modName)
         End Try
     End Sub
 
@@ -156,7 +156,7 @@ Partial Public Class bLimitAccount : Inherits BusinessCommon
             SecurityDataDisplayList = GetSecurityDataDispList(pAcNo, pLimitNumber)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             objDTrans = Nothing
         End Try
@@ -283,7 +283,7 @@ label:
             objDTrans = Nothing
             Return blnFlag
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             instBSAccount = Nothing
         End Try
@@ -305,7 +305,7 @@ label:
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
         End Try
     End Function
 End Class

@@ -309,7 +309,7 @@ Partial Public Class bLimitAccount
 
         Catch ex As Exception
             ' Rethrown with the method name and module name attached.
-            Throw basGen.VSTLError(ex, "IsValidGeneral", g_modName)
+            Throw basGen.LANVOVEXError(ex, "IsValidGeneral", g_modName)
         Finally
             ' Dispose only the bAccounts this method created, never the caller's mvarAccounts.
             If mvarAccounts Is Nothing Then
@@ -335,7 +335,7 @@ Partial Public Class bLimitAccount
             End If
             Exit Function
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "FillStatisticsDescr", g_modName)
+            Throw basGen.LANVOVEXError(ex, "FillStatisticsDescr", g_modName)
         Finally
             objStat = Nothing
         End Try
@@ -363,7 +363,7 @@ Partial Public Class bLimitAccount
             End If
             Exit Function
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetBankCrTitle", g_modName)
+            Throw basGen.LANVOVEXError(ex, "GetBankCrTitle", g_modName)
         Finally
             objCreditLine = Nothing
             objBCreditLine = Nothing

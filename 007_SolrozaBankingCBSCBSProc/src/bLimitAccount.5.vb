@@ -146,7 +146,7 @@ Exit_Part:
             dbCustomerCreditLine = Nothing
             dtCustomerCreditLine = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "isValidCustomerCreditLine", g_modName)
+            Throw LANVOVEXError(ex, "isValidCustomerCreditLine", g_modName)
         Finally
             dbCustomerCreditLine = Nothing
             dbBankCreditLine = Nothing
@@ -206,7 +206,7 @@ Exit_Part:
             sAcName = ""
             WorkingDate = DBNull.Value
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidBranchAccount", g_modName)
+            Throw LANVOVEXError(ex, "IsValidBranchAccount", g_modName)
         End Try
     End Function
 
@@ -245,7 +245,7 @@ Exit_Part:
                 ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0171") & "|"
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidAccount", g_modName)
+            Throw LANVOVEXError(ex, "IsValidAccount", g_modName)
         Finally
             objACNew = Nothing
         End Try
@@ -296,7 +296,7 @@ Exit_Part:
             dbCustomerCreditLine = Nothing
             dt = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "isCustCrLineExists", g_modName)
+            Throw LANVOVEXError(ex, "isCustCrLineExists", g_modName)
         End Try
     End Function
 
@@ -320,7 +320,7 @@ Exit_Part:
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsCleanSecurity", g_modName)
+            Throw LANVOVEXError(ex, "IsCleanSecurity", g_modName)
         Finally
             dbStatistics = Nothing
         End Try
@@ -345,7 +345,7 @@ Exit_Part:
                 UpdateCustCrLineNewLimitUnAutho = objBCustCreditLine.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Updatation)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateCustCrLineNewLimitUnAutho ", g_modName)
+            Throw LANVOVEXError(ex, "UpdateCustCrLineNewLimitUnAutho ", g_modName)
         Finally
             objBCustCreditLine = Nothing
         End Try
@@ -415,7 +415,7 @@ Exit_Part:
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateCustCreditLine_PassRejEntry", g_modName)
+            Throw LANVOVEXError(ex, "UpdateCustCreditLine_PassRejEntry", g_modName)
         Finally
             dbCustomerCreditLine = Nothing
             dbChangeHistory = Nothing
@@ -444,7 +444,7 @@ Exit_Part:
                 UpdateCustCrLineNewLimitAutho = objBCustCreditLine.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Updatation)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateCustCrLineNewLimitAutho", g_modName)
+            Throw LANVOVEXError(ex, "UpdateCustCrLineNewLimitAutho", g_modName)
         Finally
             objBCustCreditLine = Nothing
         End Try

@@ -165,7 +165,7 @@ Partial Public Class bLimitAccount
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Pass", g_modName)
+            Throw LANVOVEXError(ex, "Pass", g_modName)
         Finally
             ' objDTrans is cleared on exit, so every Pass or Reject call creates its own data
             ' object.
@@ -179,7 +179,7 @@ Partial Public Class bLimitAccount
             objlimitAcc = New dLimitAccount
             CheckAlreadyExitRecord = objlimitAcc.CheckAlreadyExitRecord(AcNo, LimitNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckAlreadyExitRecord", g_modName)
+            Throw LANVOVEXError(ex, "CheckAlreadyExitRecord", g_modName)
         Finally
             objlimitAcc = Nothing
         End Try
@@ -228,7 +228,7 @@ Partial Public Class bLimitAccount
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "Reject", g_modName)
+            Throw LANVOVEXError(ex, "Reject", g_modName)
         Finally
             objDTrans = Nothing
         End Try
@@ -275,7 +275,7 @@ Partial Public Class bLimitAccount
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateLimitOldValuesByRejection", g_modName)
+            Throw LANVOVEXError(ex, "UpdateLimitOldValuesByRejection", g_modName)
         Finally
             objChgHist = Nothing
             objLimit = Nothing
@@ -398,7 +398,7 @@ Partial Public Class bLimitAccount
             ' Insert failures only surface as exceptions.
             GenerateStockSchedule = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateStockSchedule", g_modName)
+            Throw LANVOVEXError(ex, "GenerateStockSchedule", g_modName)
         Finally
             objBankPara = Nothing
             objStock = Nothing
@@ -414,7 +414,7 @@ Partial Public Class bLimitAccount
             rs = objLimit.GetDistSecurityLstForChgReg(pAcNo)
             GetDistSecurityListForChgReg = rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDistSecurityListForChgReg", g_modName)
+            Throw LANVOVEXError(ex, "GetDistSecurityListForChgReg", g_modName)
         Finally
             rs = Nothing
             objLimit = Nothing
@@ -429,7 +429,7 @@ Partial Public Class bLimitAccount
             UpdateSecurityDataStatusRejectNewLimit = objDTrans.UpdateSecurityDataStatus(pAcNo, pLimitNumber, 9, False)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateSecurityDataStatusRejectNewLimit", g_modName)
+            Throw LANVOVEXError(ex, "UpdateSecurityDataStatusRejectNewLimit", g_modName)
         End Try
 
     End Function

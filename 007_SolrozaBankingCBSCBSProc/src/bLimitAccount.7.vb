@@ -175,7 +175,7 @@ Partial Public Class bLimitAccount
             ' Any failure, including one raised partway through the AddChanges calls, is
             ' rethrown wrapped with the procedure name. Entries added before the failure are
             ' not removed here.
-            Throw VSTLError(ex, "RecordChanges", g_modName)
+            Throw LANVOVEXError(ex, "RecordChanges", g_modName)
         Finally
             ' Both references are released whether or not an error occurred. Running was
             ' already cleared after its number was taken, so clearing it again does no harm.

@@ -47,7 +47,7 @@ Partial Public Class bLimitAccount
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkLimitAsCloseOnAcClosing", g_modName)
+            Throw LANVOVEXError(ex, "MarkLimitAsCloseOnAcClosing", g_modName)
         Finally
             objDTrans = Nothing
             dtMaster = Nothing
@@ -67,7 +67,7 @@ Partial Public Class bLimitAccount
             GetFrozenLimit = obj.GetFrozenLimitByAcno_Lmt(pAcNo, pLimitNumber, mWorkingDate)
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFrozenLimit", g_modName)
+            Throw LANVOVEXError(ex, "GetFrozenLimit", g_modName)
         Finally
             obj = Nothing
         End Try
@@ -86,7 +86,7 @@ Partial Public Class bLimitAccount
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "isLimitAlreadyFreezed", g_modName)
+            Throw LANVOVEXError(ex, "isLimitAlreadyFreezed", g_modName)
         Finally
             obj = Nothing
         End Try
@@ -101,7 +101,7 @@ Partial Public Class bLimitAccount
             GetSecurityDataDispList = objSecurityData.GetSecurityDataList(pAcNo, pLimitNumber)
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSecurityDataDispList", g_modName)
+            Throw LANVOVEXError(ex, "GetSecurityDataDispList", g_modName)
         Finally
             objSecurityData = Nothing
         End Try
@@ -155,7 +155,7 @@ Partial Public Class bLimitAccount
             AddUpdateSecurityDataCollection = bResult
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "AddUpdateSecurityDataCollection", g_modName)
+            Throw LANVOVEXError(ex, "AddUpdateSecurityDataCollection", g_modName)
         Finally
             objSData = Nothing
         End Try
@@ -178,7 +178,7 @@ Partial Public Class bLimitAccount
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckLimitSec_Nature", g_modName)
+            Throw LANVOVEXError(ex, "CheckLimitSec_Nature", g_modName)
         Finally
             obj = Nothing
         End Try
@@ -206,7 +206,7 @@ Partial Public Class bLimitAccount
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLimitdetailsList", g_modName)
+            Throw LANVOVEXError(ex, "GetLimitdetailsList", g_modName)
         Finally
             obj = Nothing
         End Try
@@ -224,7 +224,7 @@ Partial Public Class bLimitAccount
             GetListForQuery = mdt
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForQuery", g_modName)
+            Throw LANVOVEXError(ex, "GetListForQuery", g_modName)
         Finally
             mdt = Nothing
             objDtrans = Nothing
@@ -243,7 +243,7 @@ Partial Public Class bLimitAccount
             If pDT.Rows.Count > 0 Then GetList = pDT Else GetList = Nothing
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         Finally
             pDT = Nothing
             objDTrans = Nothing
@@ -311,7 +311,7 @@ Partial Public Class bLimitAccount
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         Finally
             objDtrans = Nothing
         End Try
@@ -369,7 +369,7 @@ Partial Public Class bLimitAccount
             Next mDRow
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateSecurityMaster", g_modName)
+            Throw LANVOVEXError(ex, "UpdateSecurityMaster", g_modName)
         Finally
             objSecMaster = Nothing
             objSecData = Nothing
@@ -454,7 +454,7 @@ Partial Public Class bLimitAccount
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkLienForrenewal", g_modName)
+            Throw LANVOVEXError(ex, "MarkLienForrenewal", g_modName)
         Finally
             objLien = Nothing
             mSecData = Nothing
@@ -507,7 +507,7 @@ Partial Public Class bLimitAccount
             GenerateInspectionSchedule = True
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateInspectionSchedule", g_modName)
+            Throw LANVOVEXError(ex, "GenerateInspectionSchedule", g_modName)
         Finally
             objBankParam = Nothing
             objDeposit = Nothing
@@ -572,7 +572,7 @@ Partial Public Class bLimitAccount
             End With
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkLienForCancellation", g_modName)
+            Throw LANVOVEXError(ex, "MarkLienForCancellation", g_modName)
         Finally
             objLien = Nothing
             mSecData = Nothing

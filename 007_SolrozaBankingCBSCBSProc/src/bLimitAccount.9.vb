@@ -71,7 +71,7 @@ Partial Public Class bLimitAccount
                 GenerateInspectionScheduleUtility = True
             End If
         Catch excp As Exception
-            Throw VSTLError(excp, "GenerateInspectionScheduleUtility", g_ModName)
+            Throw LANVOVEXError(excp, "GenerateInspectionScheduleUtility", g_ModName)
         Finally
             objBankParm = Nothing
             objInspTrn = Nothing
@@ -133,7 +133,7 @@ Partial Public Class bLimitAccount
             End If
             Return True
         Catch excp As Exception
-            Throw VSTLError(excp, "ReverseOldSecurityDataValues", g_ModName)
+            Throw LANVOVEXError(excp, "ReverseOldSecurityDataValues", g_ModName)
         Finally
             objSecurityData = Nothing
             objSecurityDataHisD = Nothing
@@ -181,7 +181,7 @@ Partial Public Class bLimitAccount
             End With
             GenerateReviewSchedule = True
         Catch excp As Exception
-            Throw VSTLError(excp, "GenerateReviewSchedule", g_ModName)
+            Throw LANVOVEXError(excp, "GenerateReviewSchedule", g_ModName)
         Finally
             objLimitReviewTrn = Nothing
         End Try
@@ -194,7 +194,7 @@ Partial Public Class bLimitAccount
             ObjLimit = New dLimitAccount
             Return ObjLimit.getAcTotalLimit(dblAcno, dtWorkingDate, blnTODLimit)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcTotalLimit", g_modName)
+            Throw LANVOVEXError(ex, "GetAcTotalLimit", g_modName)
         Finally
             ObjLimit = Nothing
         End Try
@@ -206,7 +206,7 @@ Partial Public Class bLimitAccount
             ObjLimit = New dLimitAccount
             Return ObjLimit.GetSecuritycodefromLimit(dblacno, intLimitNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSecuritycodefromLimit", g_modName)
+            Throw LANVOVEXError(ex, "GetSecuritycodefromLimit", g_modName)
         Finally
             ObjLimit = Nothing
         End Try
@@ -217,7 +217,7 @@ Partial Public Class bLimitAccount
         Try
             Return objLimit.GetLastTODRecord(dblacno)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLastTODRecord", g_ModName)
+            Throw LANVOVEXError(ex, "GetLastTODRecord", g_ModName)
         Finally
             objLimit = Nothing
         End Try
@@ -264,7 +264,7 @@ Partial Public Class bLimitAccount
                 End If
             Next
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateSecurityMaster1", g_ModName)
+            Throw LANVOVEXError(ex, "UpdateSecurityMaster1", g_ModName)
         Finally
             objSecMaster = Nothing
             objSecurityData = Nothing
@@ -312,7 +312,7 @@ Partial Public Class bLimitAccount
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateIntRateForDepositLimit", g_ModName)
+            Throw LANVOVEXError(ex, "GenerateIntRateForDepositLimit", g_ModName)
         Finally
             objIntRateMaster = Nothing
             objBasecode = Nothing
@@ -337,7 +337,7 @@ Partial Public Class bLimitAccount
         Catch ex As Exception
             ' Unlike the other methods here, a failure is not rethrown; the caller sees only a
             ' False result.
-            VSTLError(ex, "MarkInsuranceAuthorised", g_modName)
+            LANVOVEXError(ex, "MarkInsuranceAuthorised", g_modName)
             MarkInsuranceAuthorised = False
         Finally
             objLimit = Nothing

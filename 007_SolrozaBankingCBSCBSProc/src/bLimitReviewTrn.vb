@@ -186,7 +186,7 @@ Public Class bLimitReviewTrn
            ScrutinyReq = IIf(IsDBNull(rsMain.Rows(0).Item("ScrutinyReq")), 0, rsMain.Rows(0).Item("ScrutinyReq"))
            ScrutinyDetails = IIf(IsDBNull(rsMain.Rows(0).Item("ScrutinyDetails")), "", rsMain.Rows(0).Item("ScrutinyDetails"))
        Catch ex As Exception
-           Throw VSTLError(ex, "FillProperties", g_modName)
+           Throw LANVOVEXError(ex, "FillProperties", g_modName)
        End Try
    End Sub
 
@@ -216,7 +216,7 @@ Public Class bLimitReviewTrn
            dr("ScrutinyReq") = IIf(mvarScrutinyReq = 0, DBNull.Value, mvarScrutinyReq)
            dr("ScrutinyDetails") = IIf(mvarScrutinyDetails = "", DBNull.Value, mvarScrutinyDetails)
        Catch ex As Exception
-           Throw VSTLError(ex, "FillRs", g_modName)
+           Throw LANVOVEXError(ex, "FillRs", g_modName)
        End Try
    End Sub
 
@@ -232,7 +232,7 @@ Public Class bLimitReviewTrn
                GetRecord = True
            End If
        Catch ex As Exception
-           Throw VSTLError(ex, "GetRecord", g_modName)
+           Throw LANVOVEXError(ex, "GetRecord", g_modName)
        Finally
            goData = Nothing
        End Try
@@ -267,7 +267,7 @@ Public Class bLimitReviewTrn
            InsertUpdateRecord = goData.InsertUpdateRecord(rsMain)
 
        Catch ex As Exception
-           Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+           Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
        Finally
            goData = Nothing
        End Try

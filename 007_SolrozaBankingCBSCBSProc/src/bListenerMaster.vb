@@ -123,7 +123,7 @@ Public Class bListenerMaster
                 EntryNode = IIf(IsDBNull(.Item("EntryNode")), 0, .Item("EntryNode"))
 
             Catch ex As Exception
-                Throw VSTLError(ex, "FillProperties", gModuleName)
+                Throw LANVOVEXError(ex, "FillProperties", gModuleName)
             End Try
         End With
 
@@ -148,7 +148,7 @@ Public Class bListenerMaster
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
 
     End Sub
@@ -171,7 +171,7 @@ Public Class bListenerMaster
             Call FillProperties()
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
 
     End Function
@@ -207,7 +207,7 @@ Public Class bListenerMaster
                 ADDChangeHistory(9999, "listenermaster", "Auto", mvarAuto, "New Auto " & Auto, Auto, 0, EntryOpr, EntryOpr, 1, EntryNode, Auto, 0, Nothing, Nothing, 0)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
 
         InsertUpdateRecord = bFlag
@@ -224,7 +224,7 @@ Public Class bListenerMaster
         Try
             rsData = objData.GetList()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
         Return rsData
     End Function
@@ -280,7 +280,7 @@ Public Class bListenerMaster
                 End With
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
 
     End Sub

@@ -385,7 +385,7 @@ Public Class bLoanAccountTypePara
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordNew", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordNew", g_modName)
         Finally
             rsInt = Nothing
         End Try
@@ -491,7 +491,7 @@ Public Class bLoanAccountTypePara
 
     ''' <summary>
     ''' In new mode this adds a row and logs one creation entry. In edit mode it needs an earlier
-    ''' successful GetRecord and logs each changed field. Errors are rethrown through VSTLError
+    ''' successful GetRecord and logs each changed field. Errors are rethrown through LANVOVEXError
     ''' rather than returned as False.
     ''' </summary>
     Public Function InsertUpdateRecord(ByVal UpdateMode As DataUpdateEnum) As Boolean
@@ -515,7 +515,7 @@ Public Class bLoanAccountTypePara
             Else
                 ' Edit mode needs an earlier GetRecord call that found a row. rsMain starts as an
                 ' empty table, and GetRecord replaces it even when nothing matches. In either case
-                ' Rows(0) throws here, and the error is wrapped by VSTLError.
+                ' Rows(0) throws here, and the error is wrapped by LANVOVEXError.
                 dr = rsMain.Rows(0)
             End If
 
@@ -542,7 +542,7 @@ Public Class bLoanAccountTypePara
 
         Catch ex As Exception
             InsertUpdateRecord = False
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
 
         Finally
             rsBranch = Nothing
@@ -560,7 +560,7 @@ Public Class bLoanAccountTypePara
             rsInt = New dLoanAccountTypePara
             GetCurrencyCode = rsInt.GetCurrencyCode(AcType)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordNew", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordNew", g_modName)
         End Try
     End Function
 
@@ -778,7 +778,7 @@ Public Class bLoanAccountTypePara
 
             rsOld = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", g_modName)
+            Throw LANVOVEXError(ex, "RecordChanges", g_modName)
         End Try
 
     End Sub

@@ -357,7 +357,7 @@ Public Class bLoanAdvRecovery : Inherits BusinessCommon
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             dll = Nothing
         End Try
@@ -384,7 +384,7 @@ Public Class bLoanAdvRecovery : Inherits BusinessCommon
             FillRs()
             InsertUpdateRecord = dl.InsertUpdateRecord(rsMain)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             dl = Nothing
         End Try
@@ -425,7 +425,7 @@ Public Class bLoanAdvRecovery : Inherits BusinessCommon
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidAccount", g_modName)
+            Throw LANVOVEXError(ex, "IsValidAccount", g_modName)
         End Try
     End Function
 
@@ -465,7 +465,7 @@ Public Class bLoanAdvRecovery : Inherits BusinessCommon
             objOutAccounts = objAcMaster
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidAccount", g_modName)
+            Throw LANVOVEXError(ex, "IsValidAccount", g_modName)
         Finally
             objAcMaster = Nothing
         End Try
@@ -488,7 +488,7 @@ Public Class bLoanAdvRecovery : Inherits BusinessCommon
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckAcNoExitsInAdvRecovery", g_modName)
+            Throw LANVOVEXError(ex, "CheckAcNoExitsInAdvRecovery", g_modName)
         Finally
             db = Nothing
         End Try
@@ -508,7 +508,7 @@ Public Class bLoanAdvRecovery : Inherits BusinessCommon
                 GetRecordByCashierAuto = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByCashierAuto", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordByCashierAuto", g_modName)
         Finally
             dll = Nothing
         End Try
@@ -528,7 +528,7 @@ Public Class bLoanAdvRecovery : Inherits BusinessCommon
                 GetRecordByDailyAuto = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByDailyAuto", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordByDailyAuto", g_modName)
         Finally
             dll = Nothing
         End Try

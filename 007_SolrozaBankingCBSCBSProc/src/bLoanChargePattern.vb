@@ -125,7 +125,7 @@ Public Class bLoanChargePattern
 
         Catch ex As Exception
             obj = Nothing
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -163,13 +163,13 @@ Public Class bLoanChargePattern
             InsertUpdateRecord = blnTemp
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     Private Function CalculateChargesForLoan() As Decimal
         Try
         Catch ex As Exception
-            Throw VSTLError(ex, "CalculateChargesForLoan", gModuleName)
+            Throw LANVOVEXError(ex, "CalculateChargesForLoan", gModuleName)
         End Try
     End Function
 End Class

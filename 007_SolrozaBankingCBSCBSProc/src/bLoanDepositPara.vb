@@ -116,7 +116,7 @@ Public Class bLoanDepositPara
         Catch ex As Exception
             ' Every failure is rethrown wrapped with this method and module name; no partial
             ' result is returned.
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -150,7 +150,7 @@ Public Class bLoanDepositPara
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -171,7 +171,7 @@ Public Class bLoanDepositPara
             Me.ErrorStr = "Record not Found"
             GetRecordByAuto = False
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByAuto", gModuleName)
         End Try
     End Function
 
@@ -195,7 +195,7 @@ Public Class bLoanDepositPara
             Me.ErrorStr = "Record not Found"
             GetRecordbyAcType = False
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordbyAcType", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordbyAcType", gModuleName)
         End Try
     End Function
 
@@ -225,7 +225,7 @@ Public Class bLoanDepositPara
                 FillProperties()
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     'Code ends here 

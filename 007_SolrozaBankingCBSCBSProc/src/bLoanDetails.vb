@@ -733,7 +733,7 @@ Public Class bLoanDetails
         Try
             ' With Option Strict Off, the Object from IIf is converted to the property type on
             ' assignment. A stored value outside a Short or Byte property's range throws
-            ' OverflowException, which surfaces through VSTLError.
+            ' OverflowException, which surfaces through LANVOVEXError.
             BranchCode = IIf(IsDBNull(rsMain.Rows(0).Item("BranchCode")), 0, rsMain.Rows(0).Item("BranchCode"))
             Acno = IIf(IsDBNull(rsMain.Rows(0).Item("Acno")), 0, rsMain.Rows(0).Item("Acno"))
             InstalmentAmount = IIf(IsDBNull(rsMain.Rows(0).Item("InstalmentAmount")), 0, rsMain.Rows(0).Item("InstalmentAmount"))
@@ -845,7 +845,7 @@ Public Class bLoanDetails
             ConsortiumRefAcNo = IIf(IsDBNull(rsMain.Rows(0).Item("ConsortiumRefAcNo")), 0, rsMain.Rows(0).Item("ConsortiumRefAcNo"))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -938,7 +938,7 @@ Public Class bLoanDetails
             dr.Item("ProfitCollectionFreq") = ProfitCollectionFreq
             dr.Item("ConsortiumRefAcNo") = ConsortiumRefAcNo
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -958,7 +958,7 @@ Public Class bLoanDetails
             FillProperties()
             GetRecord = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             LoanDetails = Nothing
         End Try
@@ -1001,7 +1001,7 @@ Public Class bLoanDetails
             InsertUpdateRecord = LoanDetails.InsertUpdateRecord(rsMain)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             LoanDetails = Nothing
         End Try
@@ -1214,7 +1214,7 @@ Public Class bLoanDetails
                 Next
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateLoanRepaySch", g_modName)
+            Throw LANVOVEXError(ex, "UpdateLoanRepaySch", g_modName)
         Finally
             RepaySch = Nothing
             RepaySchRs = Nothing
@@ -1263,7 +1263,7 @@ Public Class bLoanDetails
                         bDataChanged = False
                         If bRecFound Then
                             ' CDate throws InvalidCastException when either date cannot be
-                            ' converted; the error surfaces through VSTLError.
+                            ' converted; the error surfaces through LANVOVEXError.
                             If CDate(myDisbSchd.DisbDate) <> CDate(myDisbSchdColl.Item(intI).DisbDate) Then
                                 bDataChanged = True
                                 mychangehistory.AddChanges(myDisbSchdColl.Item(intI).BranchCode, _
@@ -1360,7 +1360,7 @@ Public Class bLoanDetails
             End With
             UpdateDisbSchd = True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateDisbSchd", g_modName)
+            Throw LANVOVEXError(ex, "UpdateDisbSchd", g_modName)
         Finally
             myDisbSchd = Nothing
             myDisbSchdColl_old = Nothing
@@ -1412,7 +1412,7 @@ Public Class bLoanDetails
                 ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0171")
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidNewRepaySchd", g_modName)
+            Throw LANVOVEXError(ex, "IsValidNewRepaySchd", g_modName)
         Finally
             objAccounts = Nothing
         End Try
@@ -1447,7 +1447,7 @@ Public Class bLoanDetails
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "CreateNewRepaySchedule", g_modName)
+            Throw LANVOVEXError(ex, "CreateNewRepaySchedule", g_modName)
         End Try
     End Function
 
@@ -1490,7 +1490,7 @@ Public Class bLoanDetails
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "isValidTotDisbAmt", g_modName)
+            Throw LANVOVEXError(ex, "isValidTotDisbAmt", g_modName)
         End Try
     End Function
 
@@ -1522,7 +1522,7 @@ Public Class bLoanDetails
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "getSlabRates", g_modName)
+            Throw LANVOVEXError(ex, "getSlabRates", g_modName)
         Finally
             objIntRate = Nothing
         End Try
@@ -1594,7 +1594,7 @@ Public Class bLoanDetails
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, FuncName, g_modName)
+            Throw LANVOVEXError(ex, FuncName, g_modName)
         Finally
             mvarAcc = Nothing
             mvarChgCalcClass = Nothing
@@ -1615,7 +1615,7 @@ Public Class bLoanDetails
             objLoanRepaySch = New bLoanRepaymentsSchedule
             MarkPaidDateInRepaySchd = objLoanRepaySch.MarkPaidDateByTrn(pAcNo, pTrnAmount, pInstlAmt, pMarkPaidDate, pTrnAuto, pMarkCFARepay)
         Catch ex As Exception
-            Throw VSTLError(ex, FuncName, g_modName)
+            Throw LANVOVEXError(ex, FuncName, g_modName)
         Finally
             objLoanRepaySch = Nothing
         End Try
@@ -1628,7 +1628,7 @@ Public Class bLoanDetails
             objLoanRepaySch = New bLoanRepaymentsSchedule
             UnMarkPaidDateInRepaySchd = objLoanRepaySch.UnMarkPaidDateByTrn(pAcNo, pTrnAmount, pInstlAmt)
         Catch ex As Exception
-            Throw VSTLError(ex, FuncName, g_modName)
+            Throw LANVOVEXError(ex, FuncName, g_modName)
         Finally
             objLoanRepaySch = Nothing
         End Try
@@ -1646,7 +1646,7 @@ Public Class bLoanDetails
             GetLoanInterestAmount = ((intNoofInst / 2) * (intNoofInst + 1) * CDbl(crInstAmt) * CDbl(crRate)) / 1200
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLoanInterestAmount", g_modName)
+            Throw LANVOVEXError(ex, "GetLoanInterestAmount", g_modName)
         End Try
     End Function
 
@@ -1737,7 +1737,7 @@ Public Class bLoanDetails
                                 LastCorrectionOpr, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.LoanAccountModification, Nothing)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", g_modName)
+            Throw LANVOVEXError(ex, "RecordChanges", g_modName)
         Finally
             mychnagehistory = Nothing
             mvarrunnum = Nothing
@@ -1772,7 +1772,7 @@ Public Class bLoanDetails
                 ReverseCorrectionDetails = LoanDetails.InsertUpdateRecord(rsMain)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, FuncName, g_modName)
+            Throw LANVOVEXError(ex, FuncName, g_modName)
 
         Finally
             LoanDetails = Nothing
@@ -1789,7 +1789,7 @@ Public Class bLoanDetails
             dtPostingdate = FetchWorkingDate(mvarBranchCode)
             GetLoanOverDueDetails = objLoanDetails.CreateLoanOverdueTable(pFromAcno, pToAcno, dtPostingdate)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLoanOverDueDetails", g_modName)
+            Throw LANVOVEXError(ex, "GetLoanOverDueDetails", g_modName)
         Finally
             objLoanDetails = Nothing
         End Try
@@ -1814,7 +1814,7 @@ Public Class bLoanDetails
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLoanOverDueDetailsByString", g_modName)
+            Throw LANVOVEXError(ex, "GetLoanOverDueDetailsByString", g_modName)
         Finally
             rsLoanFldDetails = Nothing
             objLoanDetails = Nothing
@@ -2365,7 +2365,7 @@ Public Class bLoanDetails
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateNewSchd", g_modName)
+            Throw LANVOVEXError(ex, "GenerateNewSchd", g_modName)
         Finally
             mvarLoanDetails = Nothing
 
@@ -2401,7 +2401,7 @@ Public Class bLoanDetails
             mvarLoanDetail = New dLoanDetails
             GetRecoveryAmount = mvarLoanDetail.GetRecoveryAmount(pFromTrnDate, pToTrnDate, pFromAcNo, pToAcNo)
         Catch ex As Exception
-            Throw VSTLError(ex, FuncName, g_modName)
+            Throw LANVOVEXError(ex, FuncName, g_modName)
         Finally
             mvarLoanDetail = Nothing
         End Try
@@ -2575,7 +2575,7 @@ Public Class bLoanDetails
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, FuncName, g_modName)
+            Throw LANVOVEXError(ex, FuncName, g_modName)
 
         Finally
             mvarChgCalcClass = Nothing
@@ -2597,7 +2597,7 @@ Public Class bLoanDetails
             mvarLoanDetails.UpdateTransactionAmount(iBranchCode, iBatchID, iAuto, mAmount, mCurrencyAmount, blnByAcno, dblAcno)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateTransactionAmount", g_modName)
+            Throw LANVOVEXError(ex, "UpdateTransactionAmount", g_modName)
         Finally
             mvarLoanDetails = Nothing
         End Try
@@ -2612,7 +2612,7 @@ Public Class bLoanDetails
             mvarLoanDetails.UpdateAcBalacne(dblAcno, mAmount)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateAcBalance", g_modName)
+            Throw LANVOVEXError(ex, "UpdateAcBalance", g_modName)
         Finally
             mvarLoanDetails = Nothing
         End Try
@@ -2635,7 +2635,7 @@ Public Class bLoanDetails
                 GetDuePrincipleFromSch = 0
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDuePrincipleFromSch", g_modName)
+            Throw LANVOVEXError(ex, "GetDuePrincipleFromSch", g_modName)
         Finally
             mvarDLoanDetails = Nothing
         End Try
@@ -2649,7 +2649,7 @@ Public Class bLoanDetails
             mvarDLoanDetails = New dLoanDetails
             GetAdvanceInstRecAmtFromSchForEMI = mvarDLoanDetails.GetAdvanceInstRecAmtFromSchForEMI(pAcno, mTrnDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAdvanceInstRecAmtFromSchForEMI", g_modName)
+            Throw LANVOVEXError(ex, "GetAdvanceInstRecAmtFromSchForEMI", g_modName)
         Finally
             mvarDLoanDetails = Nothing
         End Try
@@ -2663,7 +2663,7 @@ Public Class bLoanDetails
             mvarDLoanDetails = New dLoanDetails
             GetFutureDuePrinciple = mvarDLoanDetails.GetFutureDuePrinciple(pAcno, pStartDate, pEndDate, pInstType)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFutureDuePrinciple", g_modName)
+            Throw LANVOVEXError(ex, "GetFutureDuePrinciple", g_modName)
         Finally
             mvarDLoanDetails = Nothing
         End Try
@@ -2677,7 +2677,7 @@ Public Class bLoanDetails
             mvarDLoanDetails = New dLoanDetails
             GetNoOfAdvInstForChg = mvarDLoanDetails.GetNoOfAdvInstForChg(pAcno, mTrnDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFutureDuePrinciple", g_modName)
+            Throw LANVOVEXError(ex, "GetFutureDuePrinciple", g_modName)
         Finally
             mvarDLoanDetails = Nothing
         End Try

@@ -265,7 +265,7 @@ Public Class bLoanGuarantee
             End With
             Exit Sub
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -320,7 +320,7 @@ Public Class bLoanGuarantee
             End With
             Exit Sub
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 #End Region
@@ -352,7 +352,7 @@ Public Class bLoanGuarantee
                 GetRecord = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -384,12 +384,12 @@ Public Class bLoanGuarantee
             FillProperties()
             dataObj = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
     ''' Passes the account number straight to the data layer. Any failure is rethrown through
-    ''' VSTLError with this procedure and module name.
+    ''' LANVOVEXError with this procedure and module name.
     ''' </summary>
     Public Function GetList(ByVal pAcno As Double) As DataTable
         ''*************************************************
@@ -401,7 +401,7 @@ Public Class bLoanGuarantee
         Try
             GetList = objData.GetList(pAcno)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -419,7 +419,7 @@ Public Class bLoanGuarantee
         Try
             GetUnauthorisedList = objData.GetUnauthorisedList(pBranchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnauthorisedList", gModuleName)
+            Throw LANVOVEXError(ex, "GetUnauthorisedList", gModuleName)
         Finally
             objData = Nothing
         End Try

@@ -108,7 +108,7 @@ Public Class bLoanInsurance
                 status = IIf(IsDBNull(.Rows(0).Item("status")), 0, .Rows(0).Item("status"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -128,7 +128,7 @@ Public Class bLoanInsurance
                 .Rows(0).Item("status") = status
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     Public Function GetRecord(ByVal Auto As Integer) As Boolean
@@ -146,7 +146,7 @@ Public Class bLoanInsurance
                 GetRecord = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     'common for all module in all project
@@ -174,7 +174,7 @@ Public Class bLoanInsurance
             dLoanInsurance = Nothing
             Return flag
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -206,7 +206,7 @@ Public Class bLoanInsurance
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTotalInsuranceAndLimit", gModuleName)
+            Throw LANVOVEXError(ex, "GetTotalInsuranceAndLimit", gModuleName)
 
         Finally
             dLoanInsurance = Nothing

@@ -151,7 +151,7 @@ Public Class bLoanODChargesHistory
                 EntryNode = IIf(IsDBNull(.Rows(0).Item("EntryNode")), 0, .Rows(0).Item("EntryNode"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -172,7 +172,7 @@ Public Class bLoanODChargesHistory
                 .Rows(0).Item("EntryNode") = IIf(EntryNode = 0, DBNull.Value, EntryNode)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
 
     End Sub
@@ -190,7 +190,7 @@ Public Class bLoanODChargesHistory
             End If
             RS = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -212,7 +212,7 @@ Public Class bLoanODChargesHistory
 
             InsertUpdateRecord = RS.InsertUpdateRecord(rsMain)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             RS = Nothing
         End Try
@@ -258,7 +258,7 @@ Public Class bLoanODChargesHistory
                 fCalcLoanOverdueCharges = RS.InsertUpdateRecord(rsMain)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "fCalcLoanOverdueCharges", gModuleName)
+            Throw LANVOVEXError(ex, "fCalcLoanOverdueCharges", gModuleName)
         Finally
             RS = Nothing
         End Try
@@ -308,7 +308,7 @@ Public Class bLoanODChargesHistory
                 End If
             Next
         Catch ex As Exception
-            Throw VSTLError(ex, "ApplyCharge", gModuleName)
+            Throw LANVOVEXError(ex, "ApplyCharge", gModuleName)
         Finally
             RSTrnDet = Nothing
         End Try
@@ -362,7 +362,7 @@ Public Class bLoanODChargesHistory
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "sSaveDailyTrn", gModuleName)
+            Throw LANVOVEXError(ex, "sSaveDailyTrn", gModuleName)
         End Try
     End Function
 End Class

@@ -408,7 +408,7 @@ Public Class bLoanPrecloser
             FillProperties()
             GetRecord = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             dBABooking = Nothing
         End Try
@@ -434,7 +434,7 @@ Public Class bLoanPrecloser
             ' only if the data layer writes it back into that row.
             mvarAuto = rsMain.Rows(0).Item("Auto")
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             dAccBooking = Nothing
         End Try
@@ -469,7 +469,7 @@ Public Class bLoanPrecloser
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidAccount", g_modName)
+            Throw LANVOVEXError(ex, "IsValidAccount", g_modName)
         End Try
     End Function
 
@@ -517,7 +517,7 @@ Public Class bLoanPrecloser
             objOutAccounts = objAc
             IsValidAccount = True
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidAccount", g_modName)
+            Throw LANVOVEXError(ex, "IsValidAccount", g_modName)
         Finally
             objAc = Nothing
         End Try
@@ -540,7 +540,7 @@ Public Class bLoanPrecloser
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckAcNoExitsInPrecloser", g_modName)
+            Throw LANVOVEXError(ex, "CheckAcNoExitsInPrecloser", g_modName)
         Finally
             dldLoanPreCloser = Nothing
         End Try
@@ -559,7 +559,7 @@ Public Class bLoanPrecloser
             FillProperties()
             GetRecordByCashierAuto = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByCashierAuto", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordByCashierAuto", g_modName)
         Finally
             dBABooking = Nothing
         End Try
@@ -578,7 +578,7 @@ Public Class bLoanPrecloser
             FillProperties()
             GetRecordByDailyAuto = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByDailyAuto", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordByDailyAuto", g_modName)
         Finally
             dBABooking = Nothing
         End Try
@@ -598,7 +598,7 @@ Public Class bLoanPrecloser
             FillProperties()
             GetRecordByClgAuto = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByClgAuto", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordByClgAuto", g_modName)
         Finally
             dBABooking = Nothing
         End Try
@@ -691,7 +691,7 @@ Public Class bLoanPrecloser
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateTrfForLoanPrecloser", g_modName)
+            Throw LANVOVEXError(ex, "GenerateTrfForLoanPrecloser", g_modName)
         End Try
     End Function
 

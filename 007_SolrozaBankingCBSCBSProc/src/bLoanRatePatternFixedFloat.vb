@@ -163,7 +163,7 @@ Public Class bLoanRatePatternFixedFloat : Inherits BusinessCommon
         Catch exp As Exception
             ' Any exception ends the run. No transaction is opened here, so accounts already
             ' handled keep their changes.
-            Throw VSTLError(exp, "ChangeRateforFixedFloat", "")
+            Throw LANVOVEXError(exp, "ChangeRateforFixedFloat", "")
         End Try
 Err_handle:
     End Function
@@ -278,7 +278,7 @@ Err_handle:
             oLoanRepaySchedule = Nothing
             rsLoanDetails = Nothing
         Catch exp As Exception
-            Throw VSTLError(exp, "GenerateNewSchd", "")
+            Throw LANVOVEXError(exp, "GenerateNewSchd", "")
         End Try
     End Function
 
@@ -501,7 +501,7 @@ Err_handle:
                     UptoRate10 = VB.IIf(IsDBNull(!Rate10), 0, !Rate10)
 
                 Catch exp As Exception
-                    Throw VSTLError(exp, "FillProperties", gModuleName)
+                    Throw LANVOVEXError(exp, "FillProperties", gModuleName)
                 End Try
             End With
         End If
@@ -541,7 +541,7 @@ Err_handle:
 
             End With
         Catch exp As Exception
-            Throw VSTLError(exp, "FillRs", gModuleName)
+            Throw LANVOVEXError(exp, "FillRs", gModuleName)
         End Try
     End Sub
     Public Function GetRecord(ByVal pCode As Int32) As Boolean
@@ -557,7 +557,7 @@ Err_handle:
                 GetRecord = True
             End If
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecord", gModuleName)
+            Throw LANVOVEXError(exp, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByVal UpdateMode As Enums.EnumClass.DataUpdateEnum) As Boolean
@@ -586,21 +586,21 @@ Err_handle:
                 ADDChangeHistory(9999, "LoanRatePatternFixedFloat", "Code", IIf(mvarCode = 0, System.DBNull.Value, mvarCode), "New Code " & IIf(Code = 0, System.DBNull.Value, Code), Code, , CorrectedOpr, CorrectedOpr, 1, CorrectedNode, Code)
             End If
         Catch exp As Exception
-            Throw VSTLError(exp, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(exp, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     Public Function GetList() As DataTable
         Try
             GetList = objData.GetList()
         Catch exp As Exception
-            Throw VSTLError(exp, "GetList", gModuleName)
+            Throw LANVOVEXError(exp, "GetList", gModuleName)
         End Try
     End Function
     Public Function GetLoanFixedRateList() As DataTable
         Try
             GetLoanFixedRateList = objData.GetLoanFixedRateList()
         Catch exp As Exception
-            Throw VSTLError(exp, "GetLoanFixedRateList", gModuleName)
+            Throw LANVOVEXError(exp, "GetLoanFixedRateList", gModuleName)
         End Try
     End Function
 
@@ -711,7 +711,7 @@ Err_handle:
             End If
             CorrectionGLs = Nothing
         Catch exp As Exception
-            Throw VSTLError(exp, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(exp, "RecordChanges", gModuleName)
         End Try
     End Sub
 End Class

@@ -130,7 +130,7 @@ Public Class bLoanRebatParameter
                 RebateRecGLAcno = IIf(IsDBNull(.Rows(0)("RebateRecGLAcno")), 0, .Rows(0)("RebateRecGLAcno"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -165,7 +165,7 @@ Public Class bLoanRebatParameter
                     RebateRecGLAcno)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 #End Region
@@ -180,7 +180,7 @@ Public Class bLoanRebatParameter
             rsTemp = clsFP.GetList(0)
             Return rsTemp
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             rsTemp = Nothing
             clsFP = Nothing
@@ -222,7 +222,7 @@ Public Class bLoanRebatParameter
             clsFP = Nothing
             InsertUpdateRecord = dResult
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     Private Sub RecordChanges()
@@ -311,7 +311,7 @@ Public Class bLoanRebatParameter
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
     End Sub
 
@@ -331,7 +331,7 @@ Public Class bLoanRebatParameter
             End If
             clsFP = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -345,7 +345,7 @@ Public Class bLoanRebatParameter
             rsTemp = clsFp.GetPayorderAC(RemitType)
             Return rsTemp
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPayorderAC", gModuleName)
+            Throw LANVOVEXError(ex, "GetPayorderAC", gModuleName)
         Finally
             rsTemp = Nothing
             clsFp = Nothing
@@ -359,7 +359,7 @@ Public Class bLoanRebatParameter
         Try
             GetOnlyAccName = cAccName.GetOnlyAccName(pAccountNumber)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOnlyName", gModuleName)
+            Throw LANVOVEXError(ex, "GetOnlyName", gModuleName)
         Finally
             cAccName = Nothing
         End Try

@@ -216,7 +216,7 @@ Public Class bLoanRebate
 			FillProperties()
 			mdLoanRebate = Nothing
 		Catch ex As Exception
-			Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+			Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
 		Finally
 		End Try
 	End Function
@@ -298,7 +298,7 @@ Public Class bLoanRebate
 				End If
 			End With
 		Catch ex As Exception
-			Throw VSTLError(ex, "GenerateVoucherForLoanRebate", g_modName)
+			Throw LANVOVEXError(ex, "GenerateVoucherForLoanRebate", g_modName)
 		Finally
 		End Try
 	End Function

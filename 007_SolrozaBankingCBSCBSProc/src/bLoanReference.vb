@@ -5,7 +5,7 @@ Imports Solroza.Banking.CBS.Enums
 Public Class bLoanReference
     Inherits BusinessCommon
     ''' <summary>
-    ''' Passed to VSTLError so a wrapped error names this class.
+    ''' Passed to LANVOVEXError so a wrapped error names this class.
     ''' </summary>
     Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bLoanReference"
     Dim rsMain As DataTable
@@ -154,7 +154,7 @@ Public Class bLoanReference
                 mvarStatus = CType(IIf(IsDBNull(DataRw("Status")), 0, DataRw("Status")), Integer)
 
             Catch ex As Exception
-                Throw VSTLError(ex, "FillProperties", gModuleName)
+                Throw LANVOVEXError(ex, "FillProperties", gModuleName)
             End Try
         End If
     End Sub
@@ -183,7 +183,7 @@ Public Class bLoanReference
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
 
         End Try
     End Sub
@@ -201,7 +201,7 @@ Public Class bLoanReference
             FillProperties()
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function GetRecordAcno(ByVal pAcno As Double) As Boolean
@@ -214,7 +214,7 @@ Public Class bLoanReference
             FillProperties()
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordAcno", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordAcno", gModuleName)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByVal UpdateMode As EnumClass.DataUpdateEnum) As Boolean
@@ -243,7 +243,7 @@ Public Class bLoanReference
                 FillProperties()
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     Public Function GetList(ByVal pAcNo As Double) As DataTable
@@ -251,14 +251,14 @@ Public Class bLoanReference
         Try
             GetList = objData.GetList(pAcNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
     Public Function RemoveContents(ByVal AcnoID As Double) As Boolean
         Try
             RemoveContents = objData.RemoveContents(AcnoID)
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveContents", gModuleName)
+            Throw LANVOVEXError(ex, "RemoveContents", gModuleName)
         End Try
     End Function
     Public Function DeleteRecord(ByVal pBranchCode As Integer, ByVal lgAuto As Integer) As Boolean
@@ -266,7 +266,7 @@ Public Class bLoanReference
 
             DeleteRecord = objData.DeleteRecord(pBranchCode, lgAuto)
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteRecord", gModuleName)
+            Throw LANVOVEXError(ex, "DeleteRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -302,7 +302,7 @@ Public Class bLoanReference
                 End If
             Next
         Catch ex As Exception
-            Throw VSTLError(ex, "ReverseLoanReferenceDetails", gModuleName)
+            Throw LANVOVEXError(ex, "ReverseLoanReferenceDetails", gModuleName)
         End Try
     End Function
 End Class

@@ -20,7 +20,7 @@ Public Class bLoanReferenceColl : Inherits BusinessCommon : Implements IDisposab
             Exit Sub
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecords", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecords", gModuleName)
         End Try
 
     End Sub
@@ -56,7 +56,7 @@ Public Class bLoanReferenceColl : Inherits BusinessCommon : Implements IDisposab
             Exit Sub
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillCollection", gModuleName)
+            Throw LANVOVEXError(ex, "FillCollection", gModuleName)
 
         End Try
 
@@ -73,7 +73,7 @@ Public Class bLoanReferenceColl : Inherits BusinessCommon : Implements IDisposab
             Exit Sub
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveContents", gModuleName)
+            Throw LANVOVEXError(ex, "RemoveContents", gModuleName)
 
         End Try
 
@@ -91,7 +91,7 @@ Public Class bLoanReferenceColl : Inherits BusinessCommon : Implements IDisposab
             Return CType(mcolLoanReference.Item(Index), bLoanReference)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Item", gModuleName)
+            Throw LANVOVEXError(ex, "Item", gModuleName)
 
         End Try
 
@@ -107,7 +107,7 @@ Public Class bLoanReferenceColl : Inherits BusinessCommon : Implements IDisposab
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Delete", gModuleName)
+            Throw LANVOVEXError(ex, "Delete", gModuleName)
 
         End Try
 
@@ -145,14 +145,14 @@ Public Class bLoanReferenceColl : Inherits BusinessCommon : Implements IDisposab
             Add = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Add", gModuleName)
+            Throw LANVOVEXError(ex, "Add", gModuleName)
 
         End Try
 
     End Function
 
     ''' <summary>
-    ''' Errors here are not wrapped by VSTLError, unlike the other members.
+    ''' Errors here are not wrapped by LANVOVEXError, unlike the other members.
     ''' </summary>
     Public Function Save(ByRef intAddEdit As Enums.EnumClass.AcAddEditEnum) As Boolean
 

@@ -32,7 +32,7 @@ Public Class bLoanRepaymentSchColl
                 Item = mcolLoanRepaymentSch.Item(Index)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "Item", g_modName)
+            Throw LANVOVEXError(ex, "Item", g_modName)
         End Try
 
     End Function
@@ -41,7 +41,7 @@ Public Class bLoanRepaymentSchColl
             Call mcolLoanRepaymentSch.Remove(Index)
             Delete = True
         Catch ex As Exception
-            Throw VSTLError(ex, "Delete", g_modName)
+            Throw LANVOVEXError(ex, "Delete", g_modName)
         End Try
 
     End Function
@@ -68,7 +68,7 @@ Public Class bLoanRepaymentSchColl
             Add = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Add", g_modName)
+            Throw LANVOVEXError(ex, "Add", g_modName)
         Finally
             oItem = Nothing
         End Try
@@ -92,7 +92,7 @@ Public Class bLoanRepaymentSchColl
             tDt = MyLoanRepaymentSch.GetList(pAcNo)
             FillCollection(tDt, pAcNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecords", g_modName)
+            Throw LANVOVEXError(ex, "GetRecords", g_modName)
         Finally
             MyLoanRepaymentSch = Nothing
             tDt = Nothing
@@ -123,7 +123,7 @@ Public Class bLoanRepaymentSchColl
                 End With
             Next
         Catch ex As Exception
-            Throw VSTLError(ex, "FillCollection", g_modName)
+            Throw LANVOVEXError(ex, "FillCollection", g_modName)
         End Try
 
     End Sub
@@ -139,7 +139,7 @@ Public Class bLoanRepaymentSchColl
                 Next
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveContents", g_modName)
+            Throw LANVOVEXError(ex, "RemoveContents", g_modName)
         End Try
 
     End Sub
@@ -147,7 +147,7 @@ Public Class bLoanRepaymentSchColl
         Try
             MyLoanRepaymentSch = New bLoanRepaymentsSchedule
         Catch ex As Exception
-            Throw VSTLError(ex, "NewLoanRepaymentSch", g_modName)
+            Throw LANVOVEXError(ex, "NewLoanRepaymentSch", g_modName)
 
         End Try
     End Sub
@@ -211,7 +211,7 @@ Public Class bLoanRepaymentSchColl
 
 Save_Exit:
         Catch ex As Exception
-            Throw VSTLError(ex, "Save", g_modName)
+            Throw LANVOVEXError(ex, "Save", g_modName)
         End Try
     End Function
     Public Sub Dispose() Implements IDisposable.Dispose

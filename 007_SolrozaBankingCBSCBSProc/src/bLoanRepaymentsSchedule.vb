@@ -240,7 +240,7 @@ Public Class bLoanRepaymentsSchedule
                 mvarIntAppAmt = IIf(IsDBNull(rsMain.Rows(0)("IntAppAmt")), 0, rsMain.Rows(0)("IntAppAmt"))
             End With
         Catch myError As Exception
-            Throw VSTLError(myError, iProcName, g_modName)
+            Throw LANVOVEXError(myError, iProcName, g_modName)
         End Try
     End Sub
 
@@ -274,7 +274,7 @@ Public Class bLoanRepaymentsSchedule
                 dr("IntAppAmt") = IntAppAmt
             End With
         Catch myError As Exception
-            Throw VSTLError(myError, iProcName, g_modName)
+            Throw LANVOVEXError(myError, iProcName, g_modName)
         End Try
     End Sub
 
@@ -295,7 +295,7 @@ Public Class bLoanRepaymentsSchedule
                 GetRecord = False
             End If
         Catch myError As Exception
-            Throw VSTLError(myError, iProcName, g_modName)
+            Throw LANVOVEXError(myError, iProcName, g_modName)
         Finally
             objData = Nothing
         End Try
@@ -324,7 +324,7 @@ Public Class bLoanRepaymentsSchedule
             ' such as a zero OverdueOnDueDate that was written as null.
             FillProperties()
         Catch myError As Exception
-            Throw VSTLError(myError, iProcName, g_modName)
+            Throw LANVOVEXError(myError, iProcName, g_modName)
         Finally
             objData = Nothing
         End Try
@@ -338,7 +338,7 @@ Public Class bLoanRepaymentsSchedule
             objData = New dLoanRepaymentsSchedule
             GetList = objData.GetList(pAcNo)
         Catch myError As Exception
-            Throw VSTLError(myError, iProcName, g_modName)
+            Throw LANVOVEXError(myError, iProcName, g_modName)
         Finally
             objData = Nothing
         End Try
@@ -358,7 +358,7 @@ Public Class bLoanRepaymentsSchedule
                 If objData.InsertUpdateRecord(rsMain) Then DeleteInstallmentNo = True
             End If
         Catch myError As Exception
-            Throw VSTLError(myError, iProcName, g_modName)
+            Throw LANVOVEXError(myError, iProcName, g_modName)
         Finally
             objData = Nothing
         End Try
@@ -433,7 +433,7 @@ Public Class bLoanRepaymentsSchedule
             objData = Nothing
             MarkPaidDateByTrn = flgmarkpaid
         Catch myError As Exception
-            Throw VSTLError(myError, iProcName, g_modName)
+            Throw LANVOVEXError(myError, iProcName, g_modName)
         Finally
             rsRepay = Nothing
             objData = Nothing
@@ -475,7 +475,7 @@ Public Class bLoanRepaymentsSchedule
                 UnMarkPaidDateByTrn = objData.InsertUpdateRecord(rsRepay)
             End If
         Catch myError As Exception
-            Throw VSTLError(myError, iProcName, g_modName)
+            Throw LANVOVEXError(myError, iProcName, g_modName)
         Finally
             rsRepay = Nothing
             objData = Nothing
@@ -494,7 +494,7 @@ Public Class bLoanRepaymentsSchedule
             DeleteExistingSchd = objData.DeleteExistingSchd(pAcno, pFromInstNo)
             objData = Nothing
         Catch myError As Exception
-            Throw VSTLError(myError, iProcName, g_modName)
+            Throw LANVOVEXError(myError, iProcName, g_modName)
         End Try
     End Function
 
@@ -536,7 +536,7 @@ Public Class bLoanRepaymentsSchedule
             objData = New dLoanRepaymentsSchedule
             GetListToGenerateDirectCFATrans = objData.GetListToGenerateDirectCFATrans(pActype, pWorkingdate, pIsBorrowing, ForVoucher, mIsCustomerWise, pCustNo)
         Catch myError As Exception
-            Throw VSTLError(myError, iProcName, g_modName)
+            Throw LANVOVEXError(myError, iProcName, g_modName)
         Finally
             objData = Nothing
         End Try
@@ -551,7 +551,7 @@ Public Class bLoanRepaymentsSchedule
             Dim objData As New dLoanRepaymentsSchedule
             Return objData.UpdateCFARePayment(trnAuto, branchCode, acNo, trnDate, amount, balanceInstAmt, opr, iTrnDate)
         Catch myError As Exception
-            Throw VSTLError(myError, iProcName, g_modName)
+            Throw LANVOVEXError(myError, iProcName, g_modName)
         End Try
     End Function
 #End Region

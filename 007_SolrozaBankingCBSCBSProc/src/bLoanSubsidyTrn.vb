@@ -325,7 +325,7 @@ Public Class bLoanSubsidyTrn
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             aRs = Nothing
         End Try
@@ -351,7 +351,7 @@ Public Class bLoanSubsidyTrn
             ' leaves in that row becomes this object's Auto.
             mvarAuto = rsMain.Rows(0).Item("Auto")
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             aRs = Nothing
         End Try
@@ -382,7 +382,7 @@ Public Class bLoanSubsidyTrn
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidAccount", g_modName)
+            Throw LANVOVEXError(ex, "IsValidAccount", g_modName)
         End Try
     End Function
 
@@ -428,7 +428,7 @@ Public Class bLoanSubsidyTrn
             objOutAccounts = mOutAccounts
             IsValidAccount = True
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidAccount", g_modName)
+            Throw LANVOVEXError(ex, "IsValidAccount", g_modName)
         Finally
             mOutAccounts = Nothing
         End Try
@@ -448,7 +448,7 @@ Public Class bLoanSubsidyTrn
                 CheckAcNoExitsInSubsidy = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckAcNoExitsInSubsidy", g_modName)
+            Throw LANVOVEXError(ex, "CheckAcNoExitsInSubsidy", g_modName)
         Finally
             dData = Nothing
         End Try
@@ -466,7 +466,7 @@ Public Class bLoanSubsidyTrn
                 GetRecordByCashierAuto = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByCashierAuto", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordByCashierAuto", g_modName)
         Finally
             aRs = Nothing
         End Try
@@ -481,7 +481,7 @@ Public Class bLoanSubsidyTrn
                 GetRecordByDailyAuto = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByDailyAuto", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordByDailyAuto", g_modName)
         Finally
             aRs = Nothing
         End Try
@@ -496,7 +496,7 @@ Public Class bLoanSubsidyTrn
                 GetRecordByClgAuto = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByClgAuto", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordByClgAuto", g_modName)
         Finally
             aRs = Nothing
         End Try
@@ -570,7 +570,7 @@ Public Class bLoanSubsidyTrn
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateTrfForLoanSubsidyTrn", g_modName)
+            Throw LANVOVEXError(ex, "GenerateTrfForLoanSubsidyTrn", g_modName)
         End Try
     End Function
 End Class

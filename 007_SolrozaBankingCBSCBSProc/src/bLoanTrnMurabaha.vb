@@ -16,7 +16,7 @@ Public Class bLoanTrnMurabaha
        Inherits BusinessCommon
 #Region "Fields"
        ''' <summary>
-       ''' Module name passed to VSTLError so wrapped errors name this class.
+       ''' Module name passed to LANVOVEXError so wrapped errors name this class.
        ''' </summary>
        Private Const gmodulename As String = "Solroza.Banking.CBS.CBSProc.bLoanTrnMurabaha"
        Private mvarBranchCode As Integer 'local copy
@@ -665,7 +665,7 @@ Public Class bLoanTrnMurabaha
        ''' <summary>
        ''' Copies row 0 of rsMain into the properties. DBNull becomes 0 for numbers, "" for text
        ''' and DBNull.Value for the three dates. rsMain must hold at least one row with every
-       ''' column named here. A missing row or column fails and is rethrown through VSTLError.
+       ''' column named here. A missing row or column fails and is rethrown through LANVOVEXError.
        ''' </summary>
        Private Sub FillProperties()
            Try
@@ -727,7 +727,7 @@ Public Class bLoanTrnMurabaha
            Catch ex As Exception
                ' Any failure here, including a missing row or column or a failed conversion, is
                ' rethrown wrapped, never swallowed.
-               Throw VSTLError(ex, "FillProperties", gmodulename)
+               Throw LANVOVEXError(ex, "FillProperties", gmodulename)
            End Try
        End Sub
        ''' <summary>
@@ -795,7 +795,7 @@ Public Class bLoanTrnMurabaha
                    .Rows(0).Item("trfAccount") = trfAccount
                End With
            Catch ex As Exception
-               Throw VSTLError(ex, "FillRs", gmodulename)
+               Throw LANVOVEXError(ex, "FillRs", gmodulename)
            End Try
        End Sub
        ''' <summary>
@@ -820,7 +820,7 @@ Public Class bLoanTrnMurabaha
            Catch ex As Exception
                ' Errors from the data layer are wrapped and rethrown, so False means only that no
                ' row was found.
-               Throw VSTLError(ex, "GetRecord", gmodulename)
+               Throw LANVOVEXError(ex, "GetRecord", gmodulename)
            End Try
        End Function
        ''' <summary>
@@ -849,7 +849,7 @@ Public Class bLoanTrnMurabaha
                End If
                ' In update mode this writes into the row kept from the last GetRecord that found
                ' a record, so that call must come first. With no loaded row, Rows(0) does not
-               ' exist and the failure comes back wrapped by VSTLError.
+               ' exist and the failure comes back wrapped by LANVOVEXError.
                FillRs()
                ' The data layer's result is returned unchanged. FillProperties still runs before
                ' returning, whether the result is True or False.
@@ -864,7 +864,7 @@ Public Class bLoanTrnMurabaha
            Catch ex As Exception
                ' A failure inside FillRs is already wrapped there and is wrapped a second time
                ' here.
-               Throw VSTLError(ex, "InsertUpdateRecord", gmodulename)
+               Throw LANVOVEXError(ex, "InsertUpdateRecord", gmodulename)
            End Try
        End Function
        ''' <summary>
@@ -877,7 +877,7 @@ Public Class bLoanTrnMurabaha
                Dim rsTrnObj As New dLoanTrnMurabaha
                ExecuteSQL = rsTrnObj.ExecuteSQl(mstrSql)
            Catch ex As Exception
-               Throw VSTLError(ex, "ExecuteSQL", gmodulename)
+               Throw LANVOVEXError(ex, "ExecuteSQL", gmodulename)
            End Try
 
        End Function

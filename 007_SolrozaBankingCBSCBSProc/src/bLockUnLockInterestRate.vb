@@ -153,7 +153,7 @@ Public Class bLockUnLockInterestRate
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -180,7 +180,7 @@ Public Class bLockUnLockInterestRate
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -202,7 +202,7 @@ Public Class bLockUnLockInterestRate
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByAuto", gModuleName)
         Finally
             objDb = Nothing
         End Try
@@ -238,7 +238,7 @@ Public Class bLockUnLockInterestRate
             Return blnFound
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             objDb = Nothing
         End Try
@@ -261,7 +261,7 @@ Public Class bLockUnLockInterestRate
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAcNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByAcNo", gModuleName)
         Finally
             objDb = Nothing
         End Try
@@ -282,7 +282,7 @@ Public Class bLockUnLockInterestRate
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAcNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByAcNo", gModuleName)
         Finally
             objDb = Nothing
         End Try
@@ -304,7 +304,7 @@ Public Class bLockUnLockInterestRate
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAcNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByAcNo", gModuleName)
         Finally
             objDb = Nothing
         End Try
@@ -348,7 +348,7 @@ Public Class bLockUnLockInterestRate
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PassRejectLock", gModuleName)
+            Throw LANVOVEXError(ex, "PassRejectLock", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -386,7 +386,7 @@ Public Class bLockUnLockInterestRate
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PassRejectUnLock", gModuleName)
+            Throw LANVOVEXError(ex, "PassRejectUnLock", gModuleName)
         End Try
     End Function
     'If lockUnLock is 0 then it will show the list of interest rate locking for angent
@@ -399,7 +399,7 @@ Public Class bLockUnLockInterestRate
             Return objDb.GetListForAuthorisation(pBranchCode, lockUnLock)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthorisation", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForAuthorisation", gModuleName)
         End Try
     End Function
 

@@ -404,7 +404,7 @@ Public Class bLocker
             ' GetDateFromDB is needed because a Date property cannot hold DBNull.
             LastAlertDate = GetDateFromDB(rsMain.Rows(0).Item("LastAlertDate"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -456,7 +456,7 @@ Public Class bLocker
             dr("LastAlertDate") = GetDateForDB(mvarLastAlertDate)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -473,7 +473,7 @@ Public Class bLocker
                 dLocker = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             dLocker = Nothing
         End Try
@@ -562,7 +562,7 @@ Public Class bLocker
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             dLocker = Nothing
             dLockerKey = Nothing
@@ -593,7 +593,7 @@ Public Class bLocker
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
         End Try
     End Function
 
@@ -604,7 +604,7 @@ Public Class bLocker
             CheckDuplicateLocker = False
             CheckDuplicateLocker = dLocker.CheckDuplicateLocker(iBranchId, sLockerType, iLockerNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckDuplicateLocker", g_modName)
+            Throw LANVOVEXError(ex, "CheckDuplicateLocker", g_modName)
         Finally
             dLocker = Nothing
         End Try
@@ -672,7 +672,7 @@ Public Class bLocker
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "Pass", g_modName)
+            Throw LANVOVEXError(ex, "Pass", g_modName)
         Finally
             bLockerKey = Nothing
             dLimitHist = Nothing
@@ -710,7 +710,7 @@ Public Class bLocker
             dLimitHist = Nothing
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "Reject", g_modName)
+            Throw LANVOVEXError(ex, "Reject", g_modName)
         Finally
             dLimitHist = Nothing
             dLocker = Nothing
@@ -771,7 +771,7 @@ Public Class bLocker
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidLocker", g_modName)
+            Throw LANVOVEXError(ex, "IsValidLocker", g_modName)
         Finally
             bLockerParam = Nothing
         End Try
@@ -812,7 +812,7 @@ Public Class bLocker
                 IsAvailable = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsAvailable", g_modName)
+            Throw LANVOVEXError(ex, "IsAvailable", g_modName)
         End Try
     End Function
 
@@ -821,7 +821,7 @@ Public Class bLocker
             Dim dLocker As New dLocker
             GetAvailableLockers = dLocker.GetAvailableLockers(pBranchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAvailableLockers", g_modName)
+            Throw LANVOVEXError(ex, "GetAvailableLockers", g_modName)
         End Try
     End Function
 
@@ -832,7 +832,7 @@ Public Class bLocker
             GetAllotedLockers = dLocker.GetAllotedLockers(pBranchCode)
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAllotedLockers", g_modName)
+            Throw LANVOVEXError(ex, "GetAllotedLockers", g_modName)
         Finally
             dLocker = Nothing
         End Try
@@ -854,7 +854,7 @@ Public Class bLocker
             End If
             Surrunder = True
         Catch ex As Exception
-            Throw VSTLError(ex, "Surrunder", g_modName)
+            Throw LANVOVEXError(ex, "Surrunder", g_modName)
         End Try
     End Function
 
@@ -880,7 +880,7 @@ Public Class bLocker
             End If
             FreezUnFreez = True
         Catch ex As Exception
-            Throw VSTLError(ex, "FreezUnFreez", g_modName)
+            Throw LANVOVEXError(ex, "FreezUnFreez", g_modName)
         End Try
     End Function
 
@@ -891,7 +891,7 @@ Public Class bLocker
             GetUnAuthorisedList = dLocker.GetUnAuthorisedList(pBranchCode, pAuthoType, pSpr)
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnauthorisedList", g_modName)
+            Throw LANVOVEXError(ex, "GetUnauthorisedList", g_modName)
         Finally
             dLocker = Nothing
         End Try
@@ -980,7 +980,7 @@ Public Class bLocker
             PassSurrunder = True
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "PassSurrunder", g_modName)
+            Throw LANVOVEXError(ex, "PassSurrunder", g_modName)
         Finally
             bLockerAccount = Nothing
             bLockerKey = Nothing
@@ -1001,7 +1001,7 @@ Public Class bLocker
             End If
             RejectSurrunder = True
         Catch ex As Exception
-            Throw VSTLError(ex, "RejectSurrunder", g_modName)
+            Throw LANVOVEXError(ex, "RejectSurrunder", g_modName)
         End Try
     End Function
 
@@ -1013,7 +1013,7 @@ Public Class bLocker
             GetList = dLocker.GetList(pAcNo)
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         Finally
             dLocker = Nothing
         End Try
@@ -1025,7 +1025,7 @@ Public Class bLocker
             dLocker = New dLocker
             CheckDuplicatePartyKey = dLocker.CheckDuplicatePartyKey(pBranchId, pPartyKey, pLockerType)
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckDuplicatePartyKey", g_modName)
+            Throw LANVOVEXError(ex, "CheckDuplicatePartyKey", g_modName)
         End Try
     End Function
 
@@ -1036,7 +1036,7 @@ Public Class bLocker
             CheckDuplicateBankKey = dLocker.CheckDuplicateBankKey(pBranchId, pBankKey)
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckDuplicateBankKey", g_modName)
+            Throw LANVOVEXError(ex, "CheckDuplicateBankKey", g_modName)
         Finally
             dLocker = Nothing
         End Try
@@ -1074,7 +1074,7 @@ Public Class bLocker
             iCorrectionBatchID = 0
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", g_modName)
+            Throw LANVOVEXError(ex, "RecordChanges", g_modName)
         Finally
             bChangeHistory = Nothing
             dRunningNumbers = Nothing
@@ -1102,7 +1102,7 @@ Public Class bLocker
             ConvertAPP = Nothing
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "ConvertAPP", g_modName)
+            Throw LANVOVEXError(ex, "ConvertAPP", g_modName)
         End Try
     End Function
 
@@ -1150,7 +1150,7 @@ Public Class bLocker
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateBankCreditLineOldValuesByRejection", g_modName)
+            Throw LANVOVEXError(ex, "UpdateBankCreditLineOldValuesByRejection", g_modName)
         Finally
             dChangeHistory = Nothing
             dLocker = Nothing
@@ -1205,7 +1205,7 @@ Public Class bLocker
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkAsDeleted", g_modName)
+            Throw LANVOVEXError(ex, "MarkAsDeleted", g_modName)
         Finally
             dtMain = Nothing
             dtCopy = Nothing
@@ -1222,7 +1222,7 @@ Public Class bLocker
             IsValidForDeletion = True
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidForDeletion", g_modName)
+            Throw LANVOVEXError(ex, "IsValidForDeletion", g_modName)
         End Try
     End Function
 
@@ -1264,7 +1264,7 @@ Public Class bLocker
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "PassDeletion", g_modName)
+            Throw LANVOVEXError(ex, "PassDeletion", g_modName)
         Finally
             dtMain = Nothing
             dtCopy = Nothing
@@ -1313,7 +1313,7 @@ Public Class bLocker
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "RejectDeletion", g_modName)
+            Throw LANVOVEXError(ex, "RejectDeletion", g_modName)
         Finally
             dtMain = Nothing
             dtCopy = Nothing
@@ -1330,7 +1330,7 @@ Public Class bLocker
             checkLockerTypeExists = dLocker.checkLockerTypeExists(pBranchId, pLockerType)
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "checkLockerTypeExists", g_modName)
+            Throw LANVOVEXError(ex, "checkLockerTypeExists", g_modName)
         Finally
             dLocker = Nothing
         End Try
@@ -1343,7 +1343,7 @@ Public Class bLocker
             CheckLockerAllotMentAuthorised = dLocker.CheckLockerAllotMentAuthorised(LockerNo, AcNo)
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckLockerAllotMentAuthorised", g_modName)
+            Throw LANVOVEXError(ex, "CheckLockerAllotMentAuthorised", g_modName)
         Finally
             dLocker = Nothing
         End Try
@@ -1452,7 +1452,7 @@ Public Class bLocker
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateLockerPLApprVch", g_modName)
+            Throw LANVOVEXError(ex, "GenerateLockerPLApprVch", g_modName)
         Finally
             If POBO IsNot Nothing Then
                 POBO.Dispose()

@@ -427,7 +427,7 @@ Public Class bLockerAccount
             AdditionalOpr = IIf(IsDBNull(rsMain.Rows(0).Item("AdditionalOpr")), 0, rsMain.Rows(0).Item("AdditionalOpr"))
             ClosingDate = IIf(IsDBNull(rsMain.Rows(0).Item("ClosingDate")), System.DBNull.Value, rsMain.Rows(0).Item("ClosingDate"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
     Private Sub FillRs()
@@ -478,7 +478,7 @@ Public Class bLockerAccount
             dr("ExpiryDate") = GetDateForDB(ExpiryDate)
             dr("AdditionalOpr") = IIf(AdditionalOpr = 0, System.DBNull.Value, AdditionalOpr)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
     ''' <summary>
@@ -497,7 +497,7 @@ Public Class bLockerAccount
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, cFnName, g_modName)
+            Throw LANVOVEXError(ex, cFnName, g_modName)
         Finally
             objData = Nothing
         End Try
@@ -524,7 +524,7 @@ Public Class bLockerAccount
             FillRs()
             InsertUpdateRecord = objData.InsertUpdateRecord(rsMain)
         Catch ex As Exception
-            Throw VSTLError(ex, cFnName, g_modName)
+            Throw LANVOVEXError(ex, cFnName, g_modName)
         Finally
             objData = Nothing
         End Try
@@ -558,7 +558,7 @@ Public Class bLockerAccount
                 Next
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, FnName, g_modName)
+            Throw LANVOVEXError(ex, FnName, g_modName)
         Finally
             clsJoint = Nothing
         End Try
@@ -677,7 +677,7 @@ Public Class bLockerAccount
             End If
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, myFuncName, g_modName)
+            Throw LANVOVEXError(ex, myFuncName, g_modName)
         Finally
             clsLockerKey = Nothing
             clslocker = Nothing
@@ -715,7 +715,7 @@ Public Class bLockerAccount
             End With
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, myFuncName, g_modName)
+            Throw LANVOVEXError(ex, myFuncName, g_modName)
         Finally
             clslocker = Nothing
         End Try
@@ -764,7 +764,7 @@ Public Class bLockerAccount
             End If
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, myFuncName, g_modName)
+            Throw LANVOVEXError(ex, myFuncName, g_modName)
         Finally
             clslocker = Nothing
         End Try
@@ -781,7 +781,7 @@ Public Class bLockerAccount
             objData = New Solroza.Banking.CBS.CBSData.dLockerAccount
             GetLockerAcNo = objData.GetLockerAcNo(pBranchCode, pLockerType, pLockerNo, pAcNo, pAcName, LTYpe)
         Catch ex As Exception
-            Throw VSTLError(ex, FnName, g_modName)
+            Throw LANVOVEXError(ex, FnName, g_modName)
         Finally
             objData = Nothing
         End Try
@@ -813,7 +813,7 @@ Public Class bLockerAccount
             mData = New Solroza.Banking.CBS.CBSData.dLockerAccount
             CheckTotalAppropriationAmtDiff = mData.CheckTotalAppropriationAmtDiff(mMsg)
         Catch ex As Exception
-            Throw VSTLError(ex, cFnName, g_modName)
+            Throw LANVOVEXError(ex, cFnName, g_modName)
         Finally
             mData = Nothing
         End Try
@@ -972,7 +972,7 @@ Public Class bLockerAccount
             End If
             mData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, proc_, g_modName)
+            Throw LANVOVEXError(ex, proc_, g_modName)
         End Try
     End Function
     Public Function InsertLockerOprStopHistory(ByVal pBranchCode As Integer, ByVal pAcNo As Long, ByVal pWorkingDate As Date, ByVal pOpr As Integer, ByVal pMark_UnMark As Short, ByVal pReason As String) As Boolean
@@ -982,7 +982,7 @@ Public Class bLockerAccount
             mData = New Solroza.Banking.CBS.CBSData.dLockerAccount
             Return mData.InsertLockerOprStopHistory(pBranchCode, pAcNo, pWorkingDate, pOpr, pMark_UnMark, pReason)
         Catch ex As Exception
-            Throw VSTLError(ex, cFnName, g_modName)
+            Throw LANVOVEXError(ex, cFnName, g_modName)
         End Try
     End Function
     Public Function InsertIntoLockerDueDateUpdation(ByVal pBranchCode As Integer, ByVal pAcNo As Long, ByVal pDueDate As Date, ByVal pOpr As Integer) As Boolean
@@ -992,7 +992,7 @@ Public Class bLockerAccount
             mData = New Solroza.Banking.CBS.CBSData.dLockerAccount()
             Return mData.InsertIntoLockerDueDateUpdation(pBranchCode, pAcNo, pDueDate, pOpr)
         Catch ex As Exception
-            Throw VSTLError(ex, cFnName, g_modName)
+            Throw LANVOVEXError(ex, cFnName, g_modName)
         End Try
     End Function
     Public Function UpdateLockerDueDate(ByVal pBranchCode As Integer, ByVal pAcNo As Long, ByVal pDueDate As Date, ByVal pOpr As Integer) As Boolean
@@ -1002,7 +1002,7 @@ Public Class bLockerAccount
             mData = New Solroza.Banking.CBS.CBSData.dLockerAccount
             Return mData.UpdateLockerDueDate(pBranchCode, pAcNo, pDueDate, pOpr)
         Catch ex As Exception
-            Throw VSTLError(ex, cFnName, g_modName)
+            Throw LANVOVEXError(ex, cFnName, g_modName)
         End Try
     End Function
     ''' <summary>

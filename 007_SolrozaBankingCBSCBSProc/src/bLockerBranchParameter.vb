@@ -298,7 +298,7 @@ Public Class bLockerBranchParameter
             LastAppropriationDate = GetDateFromDB(rsMain.Rows(0).Item("LastAppropriationDate"))
             PenaltyRateAppliedUpto = GetDateFromDB(rsMain.Rows(0).Item("PenaltyRateAppliedUpto"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -333,7 +333,7 @@ Public Class bLockerBranchParameter
             dr.Item("LastAppropriationDate") = GetDateForDB(LastAppropriationDate)
             dr.Item("PenaltyRateAppliedUpto") = GetDateForDB(PenaltyRateAppliedUpto)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -442,7 +442,7 @@ Public Class bLockerBranchParameter
                 InsertUpdateRecord = dL.InsertUpdateRecord(rsMain)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             dL = Nothing
         End Try
@@ -457,7 +457,7 @@ Public Class bLockerBranchParameter
             dL = New CBSData.dLockerBranchParameter
             GetList = dL.GetList(pBranchCode, pTBranchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         Finally
             dL = Nothing
         End Try
@@ -473,7 +473,7 @@ Public Class bLockerBranchParameter
             dL = New CBSData.dLockerBranchParameter
             Return dL.UpdateLockerAccountAndHistory(branchCode, lockertype, oldRent, newRent, oldPeriod, newPeriod)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateLockerAccountAndHistory", g_modName)
+            Throw LANVOVEXError(ex, "UpdateLockerAccountAndHistory", g_modName)
         End Try
     End Function
 
@@ -483,7 +483,7 @@ Public Class bLockerBranchParameter
             dL = New CBSData.dLockerBranchParameter
             GetLockerHistory = dL.GetLockerHistory()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLockerHistory", g_modName)
+            Throw LANVOVEXError(ex, "GetLockerHistory", g_modName)
         Finally
             dL = Nothing
         End Try
@@ -498,7 +498,7 @@ Public Class bLockerBranchParameter
         Try
             GetCorrectionBatchID = brns.NextNumber(EnumClass.RunningNumbersEnum.msqCorrectionOperations)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCorrectionBatchId", g_modName)
+            Throw LANVOVEXError(ex, "GetCorrectionBatchId", g_modName)
         End Try
     End Function
 
@@ -641,7 +641,7 @@ Public Class bLockerBranchParameter
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", g_modName)
+            Throw LANVOVEXError(ex, "RecordChanges", g_modName)
         End Try
     End Sub
 

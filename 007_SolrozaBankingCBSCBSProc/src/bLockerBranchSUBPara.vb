@@ -138,7 +138,7 @@ Public Class bLockerBranchSubPara
             CorrOpr = IIf(IsDBNull(RSMAIN.Rows(0).Item("CorrOpr")), 0, RSMAIN.Rows(0).Item("CorrOpr"))
             CorrNode = IIf(IsDBNull(RSMAIN.Rows(0).Item("CorrNode")), 0, RSMAIN.Rows(0).Item("CorrNode"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FILLPROPERTIES", G_MODNAME)
+            Throw LANVOVEXError(ex, "FILLPROPERTIES", G_MODNAME)
         End Try
     End Sub
 
@@ -164,7 +164,7 @@ Public Class bLockerBranchSubPara
             DR("CorrOpr") = IIf(CorrOpr = 0, DBNull.Value, CorrOpr)
             DR("CorrNode") = IIf(CorrNode = 0, DBNull.Value, CorrNode)
         Catch ex As Exception
-            Throw VSTLError(ex, "FILLRS", G_MODNAME)
+            Throw LANVOVEXError(ex, "FILLRS", G_MODNAME)
         End Try
     End Sub
 
@@ -228,7 +228,7 @@ Public Class bLockerBranchSubPara
                 FILLPROPERTIES()
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "INSERTUPDATERECORD", G_MODNAME)
+            Throw LANVOVEXError(ex, "INSERTUPDATERECORD", G_MODNAME)
         Finally
             MAINDB = Nothing
         End Try

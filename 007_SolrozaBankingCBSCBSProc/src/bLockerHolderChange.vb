@@ -16,7 +16,7 @@ Public Class bLockerHolderChange
             dataLayer = New Solroza.Banking.CBS.CBSData.dLockerHolderChange
             GetRecord = dataLayer.GetRecord(pLockerAuto)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             dataLayer = Nothing
         End Try
@@ -33,7 +33,7 @@ Public Class bLockerHolderChange
             dataLayer = New Solroza.Banking.CBS.CBSData.dLockerHolderChange
             Return dataLayer.SaveLockerHolder(pLockerAuto, pOldCustNo, pNewCustNo, pOperator, pEntryDate, pEntryNode)
         Catch ex As Exception
-            Throw VSTLError(ex, "SaveLockerHolder", g_modName)
+            Throw LANVOVEXError(ex, "SaveLockerHolder", g_modName)
         Finally
             dataLayer = Nothing
         End Try
@@ -45,7 +45,7 @@ Public Class bLockerHolderChange
             dataLayer = New Solroza.Banking.CBS.CBSData.dLockerHolderChange
             GetUnAuthoriseRecordList = dataLayer.GetUnAuthoriseRecordList
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthoriseRecordList", g_modName)
+            Throw LANVOVEXError(ex, "GetUnAuthoriseRecordList", g_modName)
         Finally
             dataLayer = Nothing
         End Try
@@ -61,7 +61,7 @@ Public Class bLockerHolderChange
             GetCorrectionBatchID = bRunnNumb.NextNumber(EnumClass.RunningNumbersEnum.CorrectionBatchId)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCorrectionBatchId", g_modName)
+            Throw LANVOVEXError(ex, "GetCorrectionBatchId", g_modName)
         End Try
     End Function
 
@@ -90,7 +90,7 @@ Public Class bLockerHolderChange
                 PassRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "PassRecord", g_modName)
+            Throw LANVOVEXError(ex, "PassRecord", g_modName)
         Finally
             dataLayer = Nothing
             AuditTrail = Nothing
@@ -104,7 +104,7 @@ Public Class bLockerHolderChange
             dataLayer = New Solroza.Banking.CBS.CBSData.dLockerHolderChange
             Return dataLayer.RejectRecord(pLockerAuto, pOldCustNo, pNewCustNo, pSupervisor, pAuthoDate, pAuthoNode)
         Catch ex As Exception
-            Throw VSTLError(ex, "PassRecord", g_modName)
+            Throw LANVOVEXError(ex, "PassRecord", g_modName)
         Finally
             dataLayer = Nothing
         End Try
@@ -119,7 +119,7 @@ Public Class bLockerHolderChange
             dataLayer = New Solroza.Banking.CBS.CBSData.dLockerHolderChange
             GetLockerAutoNo = dataLayer.GetLockerAutoNo(pBranchCode, lockertype, plockernumber)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLockerAutoNo", g_modName)
+            Throw LANVOVEXError(ex, "GetLockerAutoNo", g_modName)
         Finally
             dataLayer = Nothing
         End Try

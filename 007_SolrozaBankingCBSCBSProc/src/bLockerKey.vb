@@ -161,7 +161,7 @@ Public Class bLockerKey
             ' writes it back; it is only read.
             AutoNo = rsMain.Rows(0).Item("Auto")
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
     Private Sub FillRs()
@@ -187,7 +187,7 @@ Public Class bLockerKey
             dr("Supervisor") = IIf(Supervisor = 0, DBNull.Value, Supervisor)
             dr("Authorised") = Authorised
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -206,7 +206,7 @@ Public Class bLockerKey
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             db = Nothing
         End Try
@@ -235,7 +235,7 @@ Public Class bLockerKey
             FillRs()
             InsertUpdateRecord = db.InsertUpdateRecord(rsMain)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             db = Nothing
         End Try
@@ -250,7 +250,7 @@ Public Class bLockerKey
             db = New CBSData.dLockerKey
             Return db.GetList(pBranchCode, pLockerType)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         Finally
             db = Nothing
         End Try

@@ -143,7 +143,7 @@ Public Class bLockerOperation : Inherits BusinessCommon
             Supervisor = IIf(IsDBNull(rsMain.Rows(0)("Supervisor")) = True, 0, rsMain.Rows(0)("Supervisor"))
             Authorised = IIf(IsDBNull(rsMain.Rows(0)("Authorised")) = True, 0, rsMain.Rows(0)("Authorised"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -163,7 +163,7 @@ Public Class bLockerOperation : Inherits BusinessCommon
             dr!Supervisor = IIf(Supervisor = 0, DBNull.Value, Supervisor)
             dr!Authorised = IIf(Authorised = 0, DBNull.Value, Authorised)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -203,7 +203,7 @@ Public Class bLockerOperation : Inherits BusinessCommon
             End If
             InsertUpdateRecord = bRetVal
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -215,7 +215,7 @@ Public Class bLockerOperation : Inherits BusinessCommon
             objData = New Solroza.Banking.CBS.CBSData.dLockerOperation
             GetList = objData.GetList(pBranchCode, pAcNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -227,7 +227,7 @@ Public Class bLockerOperation : Inherits BusinessCommon
             objData = New Solroza.Banking.CBS.CBSData.dLockerOperation
             GetOpenLockers = objData.GetOpenLockers(pBranchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOpenLockers", g_modName)
+            Throw LANVOVEXError(ex, "GetOpenLockers", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -253,7 +253,7 @@ SkipPwdCheck:
             IsValid = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
         Finally
             objAcno = Nothing
         End Try
@@ -266,7 +266,7 @@ SkipPwdCheck:
             objLockerOperation = New Solroza.Banking.CBS.CBSData.dLockerOperation
             IsLockerOpenForOperation = objLockerOperation.IsLockerOpenForOperation(pAcNo, pBranchId, coutInTime)
         Catch ex As Exception
-            Throw VSTLError(ex, "IsLockerOpenForOperation", g_modName)
+            Throw LANVOVEXError(ex, "IsLockerOpenForOperation", g_modName)
         Finally
             objLockerOperation = Nothing
         End Try

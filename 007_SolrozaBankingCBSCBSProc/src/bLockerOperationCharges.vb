@@ -406,7 +406,7 @@ Public Class bLockerOperationCharges
                 GetRecord = True
             End If
         Catch ex As System.Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             objTrn = Nothing
         End Try
@@ -430,7 +430,7 @@ Public Class bLockerOperationCharges
             FillRs()
             InsertUpdateRecord = objTrn.InsertUpdateRecord(rsMain)
         Catch ex As System.Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             objTrn = Nothing
         End Try
@@ -478,7 +478,7 @@ Public Class bLockerOperationCharges
             InsertUpdateRecord(DataUpdateEnum.UpdateDataMode)
             PassLockerCharges = True
         Catch ex As System.Exception
-            Throw VSTLError(ex, "PassLockerCharges", g_modName)
+            Throw LANVOVEXError(ex, "PassLockerCharges", g_modName)
         End Try
     End Function
 
@@ -638,7 +638,7 @@ Public Class bLockerOperationCharges
             Loop
             GenerateChargesVouchers = True
         Catch ex As System.Exception
-            Throw VSTLError(ex, "PassLockerCharges", g_modName)
+            Throw LANVOVEXError(ex, "PassLockerCharges", g_modName)
         End Try
 
     End Function
@@ -667,7 +667,7 @@ Public Class bLockerOperationCharges
                 Return .InsertUpdateRecord(DataUpdateEnum.InsertDataMode)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "AddRecToPendingCharges", g_modName)
+            Throw LANVOVEXError(ex, "AddRecToPendingCharges", g_modName)
 
         End Try
 

@@ -10,9 +10,9 @@ Imports Solroza.Banking.CBS.Enums.SystemEnumClass
 ''' </summary>
 Public Class bLockerParameter
 
-    Inherits CBSProc.BusinessCommon
+    Inherits Solroza.Banking.CBS.CBSProc.BusinessCommon
     ''' <summary>
-    ''' Module name passed to VSTLError in every handler.
+    ''' Module name passed to LANVOVEXError in every handler.
     ''' </summary>
     Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bLockerParameter"
 
@@ -167,7 +167,7 @@ Public Class bLockerParameter
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -178,7 +178,7 @@ Public Class bLockerParameter
 
         Try
             ' Writes into the first row only. rsMain must be loaded and hold at least one row,
-            ' otherwise Rows(0) throws and the error comes back through VSTLError.
+            ' otherwise Rows(0) throws and the error comes back through LANVOVEXError.
             dr = rsMain.Rows(0)
             ' Auto is always saved as 1, whatever the property holds.
             dr.Item("Auto") = 1
@@ -197,7 +197,7 @@ Public Class bLockerParameter
             dr.Item("NoOfFreeOpr") = IIf(NoOfFreeOpr = 0, DBNull.Value, NoOfFreeOpr)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -225,7 +225,7 @@ Public Class bLockerParameter
             End If
         Catch ex As Exception
             ' Any failure while loading is reported as False instead of being rethrown through
-            ' VSTLError as the other methods do. rsMain keeps its earlier table only when the
+            ' LANVOVEXError as the other methods do. rsMain keeps its earlier table only when the
             ' data call itself throws.
             Return False
         Finally
@@ -236,7 +236,7 @@ Public Class bLockerParameter
 
     ''' <summary>
     ''' Saves the parameters. Returns False when the data layer reports failure and rethrows
-    ''' other errors through VSTLError.
+    ''' other errors through LANVOVEXError.
     ''' </summary>
     Public Function InsertUpdateRecord(ByRef UpdateMode As DataUpdateEnum) As Boolean
         Dim objData As CBSData.dLockerParameter
@@ -276,7 +276,7 @@ Public Class bLockerParameter
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -292,7 +292,7 @@ Public Class bLockerParameter
             GetCorrectionBatchID = objRunNo.NextNumber(RunningNumbersEnum.RunNumLockerParameterCorrectionBatchID)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCorrectionBatchId", g_modName)
+            Throw LANVOVEXError(ex, "GetCorrectionBatchId", g_modName)
         End Try
     End Function
 
@@ -394,7 +394,7 @@ Public Class bLockerParameter
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", g_modName)
+            Throw LANVOVEXError(ex, "RecordChanges", g_modName)
         End Try
     End Sub
 

@@ -329,7 +329,7 @@ Public Class bLockerWaiting
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             obj = Nothing
         End Try
@@ -358,7 +358,7 @@ Public Class bLockerWaiting
             InsertUpdateRecord = obj.InsertUpdateRecord(rsMain)
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             obj = Nothing
         End Try

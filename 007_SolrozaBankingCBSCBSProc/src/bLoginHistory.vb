@@ -109,7 +109,7 @@ Public Class bLoginHistory
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
 
     End Function
@@ -122,7 +122,7 @@ Public Class bLoginHistory
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -200,7 +200,7 @@ Public Class bLoginHistory
             Return blnFound
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -212,7 +212,7 @@ Public Class bLoginHistory
         Try
             Return objDB.UpdateLoginLog(pTerminalNo, pUserID)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateLoginLog", g_modName)
+            Throw LANVOVEXError(ex, "UpdateLoginLog", g_modName)
         End Try
     End Function
 

@@ -47,7 +47,7 @@ Public Class bLooseChequeBook
             PaidInd = IIf(IsDBNull(rsMain.Rows(0)("PaidInd")), "", rsMain.Rows(0)("PaidInd"))
             Authorised = IIf(IsDBNull(rsMain.Rows(0)("Authorised")), 0, rsMain.Rows(0)("Authorised"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
 
     End Sub
@@ -74,7 +74,7 @@ Public Class bLooseChequeBook
             dr("PaidInd") = IIf(PaidInd = "", DBNull.Value, PaidInd)
             dr("Authorised") = Authorised
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
 
     End Sub
@@ -248,7 +248,7 @@ Public Class bLooseChequeBook
             If InsertUpdateRecord Then
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             pData = Nothing
         End Try
@@ -268,7 +268,7 @@ Public Class bLooseChequeBook
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForMarking", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordForMarking", g_modName)
         Finally
             pData = Nothing
         End Try
@@ -291,7 +291,7 @@ Public Class bLooseChequeBook
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkPaid", g_modName)
+            Throw LANVOVEXError(ex, "MarkPaid", g_modName)
         Finally
 
         End Try
@@ -328,7 +328,7 @@ Public Class bLooseChequeBook
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ChequeStatusMarking", g_modName)
+            Throw LANVOVEXError(ex, "ChequeStatusMarking", g_modName)
         Finally
             pLooseCheque = Nothing
             pDatatable = Nothing

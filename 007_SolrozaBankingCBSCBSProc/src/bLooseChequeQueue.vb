@@ -10,7 +10,7 @@ Public Class bLooseChequeQueue
     Inherits BusinessCommon
 
     ''' <summary>
-    ''' Module name passed to VSTLError so errors raised here carry this class's full name.
+    ''' Module name passed to LANVOVEXError so errors raised here carry this class's full name.
     ''' </summary>
     Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bLooseChequeQueue"
     Private mvarAuto As Integer 'local copy
@@ -158,7 +158,7 @@ Public Class bLooseChequeQueue
             Status = CShort(VB.IIf(IsDBNull(rsMain.Rows(0)("Status")) = True, 0, rsMain.Rows(0)("Status")))
             AuthoriseDate = VB.IIf(IsDBNull(rsMain.Rows(0)("AuthoriseDate")) = True, DBNull.Value, rsMain.Rows(0)("AuthoriseDate"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -190,7 +190,7 @@ Public Class bLooseChequeQueue
             ' unchanged.
             dr("AuthoriseDate") = VB.IIf(IsNothing(AuthoriseDate) = True, DBNull.Value, AuthoriseDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
 
     End Sub
@@ -237,7 +237,7 @@ Public Class bLooseChequeQueue
             blnSaved = dLCQ.InsertUpdateRecord(rsMain)
             Return blnSaved
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             dLCQ = Nothing
         End Try
@@ -249,7 +249,7 @@ Public Class bLooseChequeQueue
             dLCQ = New dLooseChequeQueue
             Return dLCQ.GetListForAuthorisation(pBranchId, pSpr)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthorisation", g_modName)
+            Throw LANVOVEXError(ex, "GetListForAuthorisation", g_modName)
         Finally
             dLCQ = Nothing
         End Try

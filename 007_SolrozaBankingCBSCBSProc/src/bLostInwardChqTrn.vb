@@ -236,7 +236,7 @@ Public Class bLostInwardChqTrn
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -351,9 +351,9 @@ Public Class bLostInwardChqTrn
             End If
             Return a
         Catch ex As Exception
-            ' Errors are rethrown through VSTLError with the method and module names, whereas
+            ' Errors are rethrown through LANVOVEXError with the method and module names, whereas
             ' GetRecord returns False instead.
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -376,7 +376,7 @@ Public Class bLostInwardChqTrn
             Return rsHOAuth
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForHOLOSTAuthorisation", g_modName)
+            Throw LANVOVEXError(ex, "GetListForHOLOSTAuthorisation", g_modName)
         Finally
             objData = Nothing
             rsAuth = Nothing
@@ -404,7 +404,7 @@ Public Class bLostInwardChqTrn
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForBranchLeveLostAuthorisation", g_modName)
+            Throw LANVOVEXError(ex, "GetListForBranchLeveLostAuthorisation", g_modName)
         Finally
             objData = Nothing
             ' Clearing rsAuth here does not affect the caller. The Return value is already

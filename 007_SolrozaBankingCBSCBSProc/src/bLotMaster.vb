@@ -199,7 +199,7 @@ Public Class bLotMaster
             Reversed = IIf(IsDBNull(rsMain.Rows(0).Item("Reversed")), 0, rsMain.Rows(0).Item("Reversed"))
 
         Catch ex As Exception
-            Throw (VSTLError(ex, "FillProperties", g_modName))
+            Throw (LANVOVEXError(ex, "FillProperties", g_modName))
         End Try
     End Sub
     ''' <summary>
@@ -227,7 +227,7 @@ Public Class bLotMaster
             dr.Item("Despatch") = Despatch
 
         Catch ex As Exception
-            Throw (VSTLError(ex, "FillRs", g_modName))
+            Throw (LANVOVEXError(ex, "FillRs", g_modName))
         End Try
     End Sub
     ''' <summary>
@@ -273,7 +273,7 @@ Public Class bLotMaster
             InsertUpdateRecord = lgResult
 
         Catch ex As Exception
-            Throw (VSTLError(ex, "InsertUpdateRecord", g_modName))
+            Throw (LANVOVEXError(ex, "InsertUpdateRecord", g_modName))
         Finally
             objTD = Nothing
         End Try
@@ -298,7 +298,7 @@ Public Class bLotMaster
                 GetListByBranchId = Nothing
             End If
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetListByBranchId", g_modName))
+            Throw (LANVOVEXError(ex, "GetListByBranchId", g_modName))
         Finally
             objLotData = Nothing
             rsLots = Nothing
@@ -353,7 +353,7 @@ Public Class bLotMaster
                 Return Nothing
             End If
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetListToMarkReceived", g_modName))
+            Throw (LANVOVEXError(ex, "GetListToMarkReceived", g_modName))
         Finally
             objLotData = Nothing
             objBrMstr = Nothing
@@ -494,7 +494,7 @@ Public Class bLotMaster
                 End If
             End If
         Catch ex As Exception
-            Throw (VSTLError(ex, "MarkLotReceived", g_modName))
+            Throw (LANVOVEXError(ex, "MarkLotReceived", g_modName))
         Finally
             objLotData = Nothing
             objBr = Nothing
@@ -542,7 +542,7 @@ Public Class bLotMaster
                 Return Nothing
             End If
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetListToMarkAsMerged", g_modName))
+            Throw (LANVOVEXError(ex, "GetListToMarkAsMerged", g_modName))
         Finally
             objLotData = Nothing
             objBrMstr = Nothing
@@ -585,7 +585,7 @@ Public Class bLotMaster
                 Return Nothing
             End If
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetListToMarkAsReversed", g_modName))
+            Throw (LANVOVEXError(ex, "GetListToMarkAsReversed", g_modName))
         Finally
             objLotData = Nothing
             objBrMstr = Nothing
@@ -622,7 +622,7 @@ Public Class bLotMaster
                 Return objLotData.GetListToMarkAsReversedNew(intClgTp, intSrviceBrCityCode, lgLoginServiceBr)
             End If
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetListToMarkAsReversedNew", g_modName))
+            Throw (LANVOVEXError(ex, "GetListToMarkAsReversedNew", g_modName))
         Finally
             objLotData = Nothing
             objBrMstr = Nothing
@@ -791,7 +791,7 @@ Public Class bLotMaster
                 End If
             End If
         Catch ex As Exception
-            Throw (VSTLError(ex, "MarkLotAsMerged", g_modName))
+            Throw (LANVOVEXError(ex, "MarkLotAsMerged", g_modName))
         Finally
             rsLotMstr = Nothing
             objLotData = Nothing
@@ -818,7 +818,7 @@ Public Class bLotMaster
                 Return Nothing
             End If
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetListForDespatch", g_modName))
+            Throw (LANVOVEXError(ex, "GetListForDespatch", g_modName))
         Finally
             rsLots = Nothing
             objLotData = Nothing
@@ -945,7 +945,7 @@ Public Class bLotMaster
 
             Exit Function
         Catch ex As Exception
-            Throw (VSTLError(ex, "MarkLotsAsDespatchedvv", g_modName))
+            Throw (LANVOVEXError(ex, "MarkLotsAsDespatchedvv", g_modName))
         Finally
             rsLotMstr = Nothing
             objLotData = Nothing
@@ -1015,7 +1015,7 @@ Public Class bLotMaster
             End If
             Exit Function
         Catch ex As Exception
-            Throw (VSTLError(ex, "MarkLotAsReversed", g_modName))
+            Throw (LANVOVEXError(ex, "MarkLotAsReversed", g_modName))
         Finally
             rsLotMstr = Nothing
             objBr = Nothing
@@ -1073,7 +1073,7 @@ Public Class bLotMaster
             End If
             Exit Function
         Catch ex As Exception
-            Throw (VSTLError(ex, "MarkLotAsReversed", g_modName))
+            Throw (LANVOVEXError(ex, "MarkLotAsReversed", g_modName))
         Finally
             rsLotMstr = Nothing
             objLotData = Nothing

@@ -289,7 +289,7 @@ Public Function GetRecord(ByVal pAuto As Integer) As Boolean
 
 		objBusinesss = Nothing
 	Catch ex As Exception
-		Throw VSTLError(ex, "GetRecord", gModuleName)
+		Throw LANVOVEXError(ex, "GetRecord", gModuleName)
 	End Try
 End Function
 Public Function InsertUpdateRecord(ByRef UpdateMode As _
@@ -331,7 +331,7 @@ Public Function InsertUpdateRecord(ByRef UpdateMode As _
 			If bRetVal Then FillProperties()
 			InsertUpdateRecord = bRetVal
 	Catch ex As Exception
-		Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+		Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 	End Try
 End Function
 
@@ -342,7 +342,7 @@ Public Function GetNextLotteryBatchID() As Integer
 	Try
 		GetNextLotteryBatchID = DBO.GetNextLotteryBatchID
 	Catch ex As Exception
-		Throw VSTLError(ex, "GetNextLotteryBatchID", gModuleName)
+		Throw LANVOVEXError(ex, "GetNextLotteryBatchID", gModuleName)
 	End Try
 End Function
 
@@ -420,7 +420,7 @@ Public Function GenerateLotteries(ByVal pFromDate As Date, ByVal pToDate As Date
 			DBO = Nothing
 			rsLottery = Nothing
 	Catch ex As Exception
-		Throw VSTLError(ex, "GenerateLotteries", gModuleName)
+		Throw LANVOVEXError(ex, "GenerateLotteries", gModuleName)
 	End Try
 End Function
 

@@ -203,7 +203,7 @@ Public Class bMBUserMaster
             ThirdPartyTrfAllow = IIf(IsDBNull(rsMain.Rows(0)("ThirdPartyTrfAllow")), 0, rsMain.Rows(0)("ThirdPartyTrfAllow"))
             UtilityPayAllow = IIf(IsDBNull(rsMain.Rows(0)("UtilityPayAllow")), 0, rsMain.Rows(0)("UtilityPayAllow"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         Finally
             objFunctions = Nothing
         End Try
@@ -247,7 +247,7 @@ Public Class bMBUserMaster
             dr("ThirdPartyTrfAllow") = IIf(ThirdPartyTrfAllow = 0, DBNull.Value, ThirdPartyTrfAllow)
             dr("UtilityPayAllow") = IIf(UtilityPayAllow = 0, DBNull.Value, UtilityPayAllow)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         Finally
             objFunctions = Nothing
         End Try
@@ -264,7 +264,7 @@ Public Class bMBUserMaster
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -279,7 +279,7 @@ Public Class bMBUserMaster
                 GetRecordByCellAndPin = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByCellAndPin", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordByCellAndPin", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -312,7 +312,7 @@ Public Class bMBUserMaster
             End If
             InsertUpdateRecord = blnResult
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -323,7 +323,7 @@ Public Class bMBUserMaster
             objData = New CBSData.dMBUserMaster
             GetRsForPinGenerate = objData.GetRsForPinGenerate(pBranch, pFromCustId, pToCustId, pGenMode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRsForPinGenerate", g_modName)
+            Throw LANVOVEXError(ex, "GetRsForPinGenerate", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -334,7 +334,7 @@ Public Class bMBUserMaster
             objData = New CBSData.dMBUserMaster
             GetRsForPinPrinting = objData.GetRsForPinPrinting(pBranch, pFromCustId, pToCustId, pCustIds, pGenMode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRsForPinPrinting", g_modName)
+            Throw LANVOVEXError(ex, "GetRsForPinPrinting", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -345,7 +345,7 @@ Public Class bMBUserMaster
             objData = New CBSData.dMBUserMaster
             DeActivatePins = objData.DeActivatePins(pCustIds)
         Catch ex As Exception
-            Throw VSTLError(ex, "DeActivatePins", g_modName)
+            Throw LANVOVEXError(ex, "DeActivatePins", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -356,7 +356,7 @@ Public Class bMBUserMaster
             objData = New CBSData.dMBUserMaster
             UpdateCmdByExc = objData.UpdateCmdByExc(pCustId, pUserID, pWorkingDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateCmdByExc", g_modName)
+            Throw LANVOVEXError(ex, "UpdateCmdByExc", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -372,7 +372,7 @@ Public Class bMBUserMaster
             lngRand = CInt(BitConverter.ToUInt32(bytRand, 0) Mod 100000001UI)
             GeneratePin = Left(lngRand, 4)
         Catch ex As Exception
-            Throw VSTLError(ex, "GeneratePin", g_modName)
+            Throw LANVOVEXError(ex, "GeneratePin", g_modName)
         Finally
             objFunctions = Nothing
         End Try
@@ -386,7 +386,7 @@ Public Class bMBUserMaster
             AddInIBPinPrintHistory = objData.AddInIBPinPrintHistory(pPinType, pCustId, pUserID, pPrintDateTime, _
             pWorkingDate, pOpr, pNode, pClientIP)
         Catch ex As Exception
-            Throw VSTLError(ex, "AddInIBPinPrintHistory", g_modName)
+            Throw LANVOVEXError(ex, "AddInIBPinPrintHistory", g_modName)
         Finally
             objData = Nothing
         End Try

@@ -224,7 +224,7 @@ Public Class bMFScheme
             Authorised = IIf(IsDBNull(rsMain.Rows(0)("Authorised")), 0, rsMain.Rows(0)("Authorised"))
             CurrentValue = IIf(IsDBNull(rsMain.Rows(0)("CurrentValue")), 0, rsMain.Rows(0)("CurrentValue"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -254,7 +254,7 @@ Public Class bMFScheme
             dr.Item("Authorised") = Authorised
             dr.Item("CurrentValue") = CurrentValue
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -271,7 +271,7 @@ Public Class bMFScheme
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             dMFScheme = Nothing
         End Try
@@ -282,7 +282,7 @@ Public Class bMFScheme
             ' only picks which result is kept.
             mvarAcName = IIf(mvarAcno = 0, "", GetAcNameForAcNo(mvarAcno))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillOtherProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillOtherProperties", g_modName)
         End Try
     End Sub
 
@@ -309,7 +309,7 @@ Public Class bMFScheme
                 FillProperties()
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             dMFScheme = Nothing
         End Try
@@ -321,7 +321,7 @@ Public Class bMFScheme
             dMFScheme = New CBSData.dMFScheme
             GetList = dMFScheme.GetList()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         Finally
             dMFScheme = Nothing
         End Try
@@ -333,7 +333,7 @@ Public Class bMFScheme
             dMFScheme = New CBSData.dMFScheme
             GetList = dMFScheme.GetList(pSubtype)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         Finally
             dMFScheme = Nothing
         End Try

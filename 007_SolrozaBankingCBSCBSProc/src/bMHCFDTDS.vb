@@ -66,7 +66,7 @@ Public Class bMHCFDTDS : Inherits BusinessCommon
 				Amount = IIf(IsDBNull(rsMain.Rows(0).Item("Amount")), 0, rsMain.Rows(0).Item("Amount"))
 				
 			Catch exc As Exception
-				Throw VSTLError(exc, "FillProperties", g_modName)
+				Throw LANVOVEXError(exc, "FillProperties", g_modName)
 			End Try
 		End Sub
 		
@@ -78,7 +78,7 @@ Public Class bMHCFDTDS : Inherits BusinessCommon
 				' Amount is a Decimal and is never DBNull, so the number itself is always stored.
 				dr.Item("Amount") = IIf(IsDBNull(Amount), DBNull.Value, Amount)
 			Catch exc As Exception
-				Throw VSTLError(exc, "FillRs", g_modName)
+				Throw LANVOVEXError(exc, "FillRs", g_modName)
 			End Try
 		End Sub
 		
@@ -104,7 +104,7 @@ Public Class bMHCFDTDS : Inherits BusinessCommon
 				End If
 				
 			Catch exc As Exception
-				Throw VSTLError(exc, "GetRecord", g_modName)
+				Throw LANVOVEXError(exc, "GetRecord", g_modName)
 			Finally
 				objData = Nothing
 			End Try
@@ -129,7 +129,7 @@ Public Class bMHCFDTDS : Inherits BusinessCommon
 					Exit Function
 				End If
 			Catch exc As Exception
-				Throw VSTLError(exc, "GetRecordByDateCondition", g_modName)
+				Throw LANVOVEXError(exc, "GetRecordByDateCondition", g_modName)
 			Finally
 				objData = Nothing
 			End Try
@@ -189,7 +189,7 @@ Public Class bMHCFDTDS : Inherits BusinessCommon
 				
 				
 			Catch exc As Exception
-				Throw VSTLError(exc, "InsertUpdateRecord", g_modName)
+				Throw LANVOVEXError(exc, "InsertUpdateRecord", g_modName)
 			Finally
 				objData = Nothing
 			End Try
@@ -211,7 +211,7 @@ Public Class bMHCFDTDS : Inherits BusinessCommon
 				UpdateRateChange = True
 				
 			Catch exc As Exception
-				Throw VSTLError(exc, "UpdateRateChange", g_modName)
+				Throw LANVOVEXError(exc, "UpdateRateChange", g_modName)
 			Finally
 				objData1 = Nothing
 				rsData = Nothing
@@ -239,7 +239,7 @@ Public Class bMHCFDTDS : Inherits BusinessCommon
 				End If
 				
 			Catch exc As Exception
-				Throw VSTLError(exc, "GetRecordForRateChange", g_modName)
+				Throw LANVOVEXError(exc, "GetRecordForRateChange", g_modName)
 			Finally
 				objData = Nothing
 				
@@ -264,7 +264,7 @@ Public Class bMHCFDTDS : Inherits BusinessCommon
 				End If
 				
 			Catch exc As Exception
-				Throw VSTLError(exc, "GetList", g_modName)
+				Throw LANVOVEXError(exc, "GetList", g_modName)
 			Finally
 				objData = Nothing
 				rsData = Nothing
@@ -289,7 +289,7 @@ Public Class bMHCFDTDS : Inherits BusinessCommon
 				End If
 				
 			Catch exc As Exception
-				Throw VSTLError(exc, "GetList", g_modName)
+				Throw LANVOVEXError(exc, "GetList", g_modName)
 			Finally
 				objData = Nothing
 				rsData = Nothing
@@ -317,7 +317,7 @@ Public Class bMHCFDTDS : Inherits BusinessCommon
 				End If
 				
 			Catch exc As Exception
-				Throw VSTLError(exc, "GetRecordForPatternAndDate", g_modName)
+				Throw LANVOVEXError(exc, "GetRecordForPatternAndDate", g_modName)
 				
 			Finally
 				lDataObj = Nothing
@@ -327,12 +327,12 @@ Public Class bMHCFDTDS : Inherits BusinessCommon
 		Public Function CheckDuplicate(ByVal ITaxNo As Short) As Boolean
 			Dim objData As dMHCFDTDS
 			' The data object is built outside Try, so an error while creating it is not wrapped
-			' by VSTLError.
+			' by LANVOVEXError.
 			objData = New dMHCFDTDS
 			Try
 				CheckDuplicate = objData.CheckDuplicate(ITaxNo)
 			Catch exc As Exception
-				Throw VSTLError(exc, "CheckDuplicate", g_modName)
+				Throw LANVOVEXError(exc, "CheckDuplicate", g_modName)
 			Finally
 				objData = Nothing
 			End Try
@@ -341,12 +341,12 @@ Public Class bMHCFDTDS : Inherits BusinessCommon
 		Public Function CheckDuplicatePattern(ByVal ITaxNo As Short) As Boolean
 			Dim objData As dMHCFDTDS
 			' The data object is built outside Try, so an error while creating it is not wrapped
-			' by VSTLError.
+			' by LANVOVEXError.
 			objData = New dMHCFDTDS
 			Try
 				CheckDuplicatePattern = objData.CheckDuplicatePattern(ITaxNo)
 			Catch exc As Exception
-				Throw VSTLError(exc, "CheckDuplicatePattern", g_modName)
+				Throw LANVOVEXError(exc, "CheckDuplicatePattern", g_modName)
 			Finally
 				objData = Nothing
 			End Try
@@ -397,7 +397,7 @@ Public Class bMHCFDTDS : Inherits BusinessCommon
 					
 				End With
 			Catch exc As Exception
-				Throw VSTLError(exc, "RecordChanges", g_modName)
+				Throw LANVOVEXError(exc, "RecordChanges", g_modName)
 			End Try
 		End Sub
 	End Class

@@ -122,7 +122,7 @@ Public Class bMICRTransactionCode
 			BaseType = IIf(IsDBNull(rsMain.Rows(0).Item("BaseType")), "", rsMain.Rows(0).Item("BaseType"))
 			
 		Catch excep As Exception
-			Throw VSTLError(excep, "FillProperties", g_modName)
+			Throw LANVOVEXError(excep, "FillProperties", g_modName)
 		End Try
 		
 	End Sub
@@ -145,7 +145,7 @@ Public Class bMICRTransactionCode
 			dr.Item("BaseType") = IIf(BaseType = "", DBNull.Value, BaseType)
 			
 		Catch excep As Exception
-			Throw VSTLError(excep, "FillRs", g_modName)
+			Throw LANVOVEXError(excep, "FillRs", g_modName)
 		End Try
 		
 	End Sub
@@ -166,7 +166,7 @@ Public Class bMICRTransactionCode
 				Exit Function
 			End If
 		Catch excep As Exception
-			Throw VSTLError(excep, PROCEDURE_NAME, g_modName)
+			Throw LANVOVEXError(excep, PROCEDURE_NAME, g_modName)
 			
 		Finally
 			MyDataFactory = Nothing
@@ -206,7 +206,7 @@ Public Class bMICRTransactionCode
 			InsertUpdateRecord = MyDataObject.InsertUpdateRecord(rsMain)
 			
 		Catch excep As Exception
-			Throw VSTLError(excep, PROCEDURE_NAME, g_modName)
+			Throw LANVOVEXError(excep, PROCEDURE_NAME, g_modName)
 		Finally
 			MyDataObject = Nothing
 		End Try
@@ -282,7 +282,7 @@ Public Class bMICRTransactionCode
 			End With
 			
 		Catch excep As Exception
-			Throw VSTLError(excep, PROCEDURE_NAME, g_modName)
+			Throw LANVOVEXError(excep, PROCEDURE_NAME, g_modName)
 		End Try
 	End Sub
 	Public Function GetList() As DataTable
@@ -295,7 +295,7 @@ Public Class bMICRTransactionCode
 			GetList = aFactory.GetList
 			
 		Catch excep As Exception
-			Throw VSTLError(excep, PROCEDURE_NAME, g_modName)
+			Throw LANVOVEXError(excep, PROCEDURE_NAME, g_modName)
 		End Try
 		
 	End Function
@@ -314,7 +314,7 @@ Public Class bMICRTransactionCode
 			GetLastChequeNumberForBranch = myDataObject.GetLastChequeNumberForBranch(pBranchId, pTrnCode)
 			
 		Catch excep As Exception
-			Throw VSTLError(excep, PROCEDURE_NAME, g_modName)
+			Throw LANVOVEXError(excep, PROCEDURE_NAME, g_modName)
 		End Try
 		
 	End Function
@@ -333,7 +333,7 @@ Public Class bMICRTransactionCode
 			UpdateLastChequeNumberForBranch = myDataObject.UpdateLastChequeNumberForBranch(pBranchId, pTrnCode, pLastChqNo)
 			
 		Catch excep As Exception
-			Throw VSTLError(excep, PROCEDURE_NAME, g_modName)
+			Throw LANVOVEXError(excep, PROCEDURE_NAME, g_modName)
 		End Try
 		
 	End Function

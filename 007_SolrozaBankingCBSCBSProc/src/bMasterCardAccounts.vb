@@ -86,7 +86,7 @@ Public Class bMasterCardAccounts
                 mvarCardType = IIf(IsDBNull(.Rows(0)("cardtype")) = True, 0, .Rows(0)("cardtype"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -104,7 +104,7 @@ Public Class bMasterCardAccounts
                 .Rows(0)("cardtype") = mvarCardType
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -124,7 +124,7 @@ Public Class bMasterCardAccounts
             End If
             clsdmastercardaccounts = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
 
     End Function
@@ -151,7 +151,7 @@ Public Class bMasterCardAccounts
             clsdmastercardaccounts = Nothing
             Return InsertUpdateRecord
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
 
     End Function
@@ -169,7 +169,7 @@ Public Class bMasterCardAccounts
             rsList = clsDs.GetList
             Return rsList
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             rsList = Nothing
             clsDs = Nothing

@@ -82,7 +82,7 @@ Public Class bMemberControl
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -102,7 +102,7 @@ Public Class bMemberControl
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 #End Region
@@ -122,7 +122,7 @@ Public Class bMemberControl
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             objMemberControl = Nothing
         End Try
@@ -149,7 +149,7 @@ Public Class bMemberControl
                 GetRecordBySocietyType = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordBySocietyType", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordBySocietyType", gModuleName)
         Finally
             objMemberControl = Nothing
         End Try
@@ -185,7 +185,7 @@ Public Class bMemberControl
             InsertUpdateRecord = objMemberControl.InsertUpdateRecord(rsMain)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             objMemberControl = Nothing
         End Try
@@ -201,7 +201,7 @@ Public Class bMemberControl
             GetList = objMemberControl.GetList
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             objMemberControl = Nothing
         End Try

@@ -3,7 +3,7 @@ Imports Solroza.Banking.CBS.CBSData
 Imports Solroza.Banking.CBS.Enums
 
 ''' <summary>
-''' Passes each call to dMenuList. Any failure is rethrown through VSTLError with the method name
+''' Passes each call to dMenuList. Any failure is rethrown through LANVOVEXError with the method name
 ''' and this module name.
 ''' </summary>
 Public Class bMenuList
@@ -22,7 +22,7 @@ Public Class bMenuList
             GetAllMenus = objMenuList.GetAllMenus(iUserLevel, pBrType, blnSystemLock)
             objMenuList = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAllMenus", g_modName)
+            Throw LANVOVEXError(ex, "GetAllMenus", g_modName)
         End Try
     End Function
 
@@ -32,7 +32,7 @@ Public Class bMenuList
             GetMenu = objMenuList.GetMenu(MenuID)
             objMenuList = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMenu", g_modName)
+            Throw LANVOVEXError(ex, "GetMenu", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -44,7 +44,7 @@ Public Class bMenuList
             objMenuList = New dMenuList
             UpdateMenuRights = objMenuList.InsertUpdateRecord(rs)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateMenuRights", g_modName)
+            Throw LANVOVEXError(ex, "UpdateMenuRights", g_modName)
         Finally
             objMenuList = Nothing
         End Try
@@ -60,7 +60,7 @@ Public Class bMenuList
             IsFunctionAllow = objMenuList.IsFunctionAllow(pUserLvl, pProgId)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsFunctionAllow", g_modName)
+            Throw LANVOVEXError(ex, "IsFunctionAllow", g_modName)
         Finally
             objMenuList = Nothing
         End Try
@@ -76,7 +76,7 @@ Public Class bMenuList
             GetMenus = objMenuList.GetMenus(pMenuType)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMenus", g_modName)
+            Throw LANVOVEXError(ex, "GetMenus", g_modName)
         Finally
             objMenuList = Nothing
         End Try

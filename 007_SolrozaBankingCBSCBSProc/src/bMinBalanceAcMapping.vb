@@ -90,7 +90,7 @@ Public Class bMinBalanceAcMapping
             CurrencyCode = IIf(IsDBNull(dr("CurrencyCode")), "", dr("CurrencyCode"))
             Status = IIf(IsDBNull(dr("Status")), 0, dr("Status"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -108,7 +108,7 @@ Public Class bMinBalanceAcMapping
             dr("CurrencyCode") = IIf(CurrencyCode = "", System.DBNull.Value, CurrencyCode)
             dr("Status") = IIf(Status = 0, System.DBNull.Value, Status)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -124,7 +124,7 @@ Public Class bMinBalanceAcMapping
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef UpdateMode As DataUpdateEnum) As Boolean
@@ -156,7 +156,7 @@ Public Class bMinBalanceAcMapping
                 Call ADDChangeHistory(9999, "MinBalanceAcTypeMapping", "Auto", Auto, "New Auto " & Auto, Auto, 0, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, Auto, 0, Nothing, Nothing, 0)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             dMinBalanceAcMapping = Nothing
         End Try
@@ -167,7 +167,7 @@ Public Class bMinBalanceAcMapping
             Dim dMinBalanceAcMapping As New dMinBalanceAcMapping
             Return dMinBalanceAcMapping.GetList()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 
@@ -176,7 +176,7 @@ Public Class bMinBalanceAcMapping
             Dim dMinBalanceAcMapping As New dMinBalanceAcMapping
             AutoNo = dMinBalanceAcMapping.AutoNo()
         Catch ex As Exception
-            Throw VSTLError(ex, "AutoNo", gModuleName)
+            Throw LANVOVEXError(ex, "AutoNo", gModuleName)
         End Try
     End Function
 
@@ -216,7 +216,7 @@ Public Class bMinBalanceAcMapping
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
 
     End Sub

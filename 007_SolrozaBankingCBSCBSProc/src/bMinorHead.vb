@@ -43,7 +43,7 @@ Public Class bMinorHead
 				Descr = IIf(IsDBNull(.Rows(0).Item("Descr")), "", .Rows(0).Item("Descr"))
 				
 			Catch excep As Exception
-				Throw VSTLError(excep, "FillProperties", g_modName)
+				Throw LANVOVEXError(excep, "FillProperties", g_modName)
 			End Try
 		End With
 	End Sub
@@ -60,7 +60,7 @@ Public Class bMinorHead
 				.Rows(0).Item("Descr") = IIf(Descr = "", DBNull.Value, Descr)
 				
 			Catch excep As Exception
-				Throw VSTLError(excep, "FillRs", g_modName)
+				Throw LANVOVEXError(excep, "FillRs", g_modName)
 			End Try
 		End With
 	End Sub
@@ -84,7 +84,7 @@ Public Class bMinorHead
 			
 			
 		Catch excep As Exception
-			Throw VSTLError(excep, PROCEDURE_NAME, g_modName)
+			Throw LANVOVEXError(excep, PROCEDURE_NAME, g_modName)
 			
 		End Try
 		
@@ -118,7 +118,7 @@ Public Class bMinorHead
 			InsertUpdateRecord = i
 			
 		Catch excep As Exception
-			Throw VSTLError(excep, PROCEDURE_NAME, g_modName)
+			Throw LANVOVEXError(excep, PROCEDURE_NAME, g_modName)
 		End Try
 		
 		
@@ -148,7 +148,7 @@ Public Class bMinorHead
 			End If
 			
 		Catch excep As Exception
-			Throw VSTLError(excep, PROCEDURE_NAME, g_modName)
+			Throw LANVOVEXError(excep, PROCEDURE_NAME, g_modName)
 			
 		End Try
 		

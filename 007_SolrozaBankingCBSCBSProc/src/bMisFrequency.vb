@@ -10,7 +10,7 @@ Public Class bMisFrequency
 
     Inherits BusinessCommon
     ''' <summary>
-    ''' Passed to VSTLError on every rethrow to name this class as the source.
+    ''' Passed to LANVOVEXError on every rethrow to name this class as the source.
     ''' </summary>
     Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bMisFrequency"
     Dim rsMain As DataTable
@@ -269,7 +269,7 @@ Public Class bMisFrequency
             dr = rsMain.Rows(0)
             ' A NULL numeric column loads as 0, so a later save stores 0 rather than NULL.
             ' CShort throws OverflowException for a stored value outside -32768..32767, and
-            ' VSTLError rethrows it.
+            ' LANVOVEXError rethrows it.
             MisEnable = CShort(IIf(IsDBNull(dr("MisEnable")), 0, dr("MisEnable")))
             WeekOfDay = CShort(IIf(IsDBNull(dr("WeekOfDay")), 0, dr("WeekOfDay")))
             GLPL = CShort(IIf(IsDBNull(dr("GLPL")), 0, dr("GLPL")))
@@ -299,7 +299,7 @@ Public Class bMisFrequency
             EntryNode = CInt(IIf(IsDBNull(dr("EntryNode")), 0, dr("EntryNode")))
             EntryTime = IIf(IsDBNull(dr("EntryTime")), DBNull.Value, dr("EntryTime"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
 
     End Sub
@@ -338,7 +338,7 @@ Public Class bMisFrequency
             dr("EntryNode") = IIf(EntryNode = Nothing, 0, EntryNode)
             dr("EntryTime") = IIf(IsNothing(EntryTime), DBNull.Value, EntryTime)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
 
     End Sub
@@ -360,7 +360,7 @@ Public Class bMisFrequency
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             MyData = Nothing
         End Try
@@ -402,7 +402,7 @@ Public Class bMisFrequency
             ' filled row.
             Return bRes
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             MyData = Nothing
         End Try

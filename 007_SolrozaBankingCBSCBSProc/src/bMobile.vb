@@ -6,7 +6,7 @@ Partial Public Class bMobile
     Inherits BusinessCommon
     ''' <summary>
     ''' Holds one mobile-banking registration and the DataTable it was loaded into. The module name
-    ''' is passed to VSTLError so wrapped errors name this class.
+    ''' is passed to LANVOVEXError so wrapped errors name this class.
     ''' </summary>
     Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bMobile"
 
@@ -254,7 +254,7 @@ Partial Public Class bMobile
                 .Authorised = IIf(IsDBNull(rsMain.Rows(0)("Authorised")), 0, rsMain.Rows(0)("Authorised"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -290,7 +290,7 @@ Partial Public Class bMobile
             dr("Supervisor") = IIf(Supervisor = 0, System.DBNull.Value, Supervisor)
             dr("Authorised") = IIf(Authorised = 0, System.DBNull.Value, Authorised)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -307,7 +307,7 @@ Partial Public Class bMobile
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             dMobile = Nothing
         End Try
@@ -316,7 +316,7 @@ Partial Public Class bMobile
 
     ''' <summary>
     ''' Returns the result of dMobile.InsertUpdateRecord for the whole table. Errors are wrapped by
-    ''' VSTLError and rethrown.
+    ''' LANVOVEXError and rethrown.
     ''' </summary>
     Public Function InsertUpdateRecord(ByRef UpdateMode As Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum) As Boolean
 
@@ -341,7 +341,7 @@ Partial Public Class bMobile
             Dim bRet As Boolean = dMobile.InsertUpdateRecord(rsMain)
             InsertUpdateRecord = bRet
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             dMobile = Nothing
         End Try

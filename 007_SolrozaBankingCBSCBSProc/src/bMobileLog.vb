@@ -153,7 +153,7 @@ Public Class bMobileLog
             End With
         Catch ex As Exception
 
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -178,7 +178,7 @@ Public Class bMobileLog
             dr("ProviderID") = mvarProviderID
         Catch ex As Exception
 
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -203,7 +203,7 @@ Public Class bMobileLog
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -229,7 +229,7 @@ Public Class bMobileLog
             If InsertUpdateRecord Then FillProperties()
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -249,7 +249,7 @@ Public Class bMobileLog
                 Return Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPendingList", g_modName)
+            Throw LANVOVEXError(ex, "GetPendingList", g_modName)
         Finally
             objData = Nothing
             ' The return value is already taken before Finally runs, so clearing the local does
@@ -264,7 +264,7 @@ Public Class bMobileLog
             objData = New dMobileLog(UseMobileServer)
             Return objData.GetLastAuto
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLastAuto", g_modName)
+            Throw LANVOVEXError(ex, "GetLastAuto", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -283,7 +283,7 @@ Public Class bMobileLog
             Return objData.GetReportRS(CustOrAcWise, StCustno, EndCustNo, Stdate, EndDate)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetReportRS", g_modName)
+            Throw LANVOVEXError(ex, "GetReportRS", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -304,7 +304,7 @@ Public Class bMobileLog
                 Return Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPendingListForProvider", g_modName)
+            Throw LANVOVEXError(ex, "GetPendingListForProvider", g_modName)
         Finally
             objData = Nothing
             rs = Nothing

@@ -2,7 +2,7 @@ Imports Solroza.Banking.CBS.CBSData
 
 ''' <summary>
 ''' Stateless wrapper. Each call uses a new dMoneyExRatePattern and rethrows errors through
-''' VSTLError tagged with the method name.
+''' LANVOVEXError tagged with the method name.
 ''' </summary>
 Public Class bMoneyExRatePattern
     Inherits BusinessCommon
@@ -16,7 +16,7 @@ Public Class bMoneyExRatePattern
             objData = New dMoneyExRatePattern
             Return objData.GetCurrencyRatePattern(pCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCurrencyRatePattern", gModuleName)
+            Throw LANVOVEXError(ex, "GetCurrencyRatePattern", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -40,7 +40,7 @@ Public Class bMoneyExRatePattern
 
             Return objData.UpdateCurrencyRatePattern(pCode, pName, pData, pErrorMessage, Terminalid, BranchCode, OprUserId, OprRunDate, AuthoInd)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateCurrencyRatePattern", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateCurrencyRatePattern", gModuleName)
         Finally
             objData = Nothing
         End Try

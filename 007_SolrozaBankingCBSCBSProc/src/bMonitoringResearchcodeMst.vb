@@ -67,7 +67,7 @@ Public Class bMonitoringResearchcodeMst
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -84,7 +84,7 @@ Public Class bMonitoringResearchcodeMst
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -97,7 +97,7 @@ Public Class bMonitoringResearchcodeMst
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
 
         End Try
 
@@ -126,7 +126,7 @@ Public Class bMonitoringResearchcodeMst
             End If
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -169,7 +169,7 @@ Public Class bMonitoringResearchcodeMst
             Return blnreturnvalue
         Catch ex As Exception
 
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 End Class

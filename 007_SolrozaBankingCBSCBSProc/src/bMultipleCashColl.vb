@@ -35,7 +35,7 @@ Public Class bMultipleCashColl
             MyCashInfo = Nothing
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "Add", g_modName)
+            Throw LANVOVEXError(ex, "Add", g_modName)
 
         End Try
     End Function
@@ -51,7 +51,7 @@ Public Class bMultipleCashColl
                 Return mCollMultipleCash.Item(iIndex)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "Item", g_modName)
+            Throw LANVOVEXError(ex, "Item", g_modName)
 
         End Try
     End Function

@@ -51,7 +51,7 @@ Public Class bMultipleChqBookingClg
 
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "Add", g_modName)
+            Throw LANVOVEXError(ex, "Add", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -67,7 +67,7 @@ Public Class bMultipleChqBookingClg
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Item", g_modName)
+            Throw LANVOVEXError(ex, "Item", g_modName)
         End Try
     End Function
     Public Function ItemFwdBook(ByRef iIndex As Short) As bForwardBooking
@@ -78,7 +78,7 @@ Public Class bMultipleChqBookingClg
                 Return mBookingClg.Item(iIndex)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "Item", g_modName)
+            Throw LANVOVEXError(ex, "Item", g_modName)
         End Try
     End Function
     ''' <summary>

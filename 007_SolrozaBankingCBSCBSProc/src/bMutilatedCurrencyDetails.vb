@@ -87,7 +87,7 @@ Public Class bMutilatedCurrencyDetails
             If rsMain.Rows.Count = 0 Then Exit Try
             FillProperties(rsMain.Rows(0))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     Private Sub FillProperties(ByVal dr As DataRow)
@@ -103,7 +103,7 @@ Public Class bMutilatedCurrencyDetails
             SeriesNo = dr("SeriesNo").ToString
             Explanation = dr("Explanation").ToString
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     Private Sub FillRs()
@@ -114,7 +114,7 @@ Public Class bMutilatedCurrencyDetails
             If rsMain.Rows.Count = 0 Then Exit Try
             FillRs(rsMain.Rows(0))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     Private Sub FillRs(ByVal dr As DataRow)
@@ -137,7 +137,7 @@ Public Class bMutilatedCurrencyDetails
                 dr("Explanation") = Explanation.Trim
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     Public Function GetRecord(ByVal AutoNo As Integer) As Boolean
@@ -158,7 +158,7 @@ Public Class bMutilatedCurrencyDetails
             FillProperties()
             GetRecord = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             rsData = Nothing
         End Try
@@ -172,7 +172,7 @@ Public Class bMutilatedCurrencyDetails
             rsData = New dMutilatedCurrencyDetails
             GetList = rsData.GetList(MasterAutoNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByVal UpdateMode As DataUpdateEnum) As Boolean
@@ -199,7 +199,7 @@ Public Class bMutilatedCurrencyDetails
             Call FillRs()
             InsertUpdateRecord = rsData.InsertUpdateRecord(rsMain)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             rsData = Nothing
         End Try
@@ -223,7 +223,7 @@ Public Class bMutilatedCurrencyDetails
                 IsValid = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         End Try
     End Function
 End Class

@@ -51,7 +51,7 @@ Public Class bMutilatedCurrencyDetailsColl
             ' Add replaces Nothing with a blank detail, so items read here are never Nothing.
             If IsNothing(mvarColl.Item(Index)) Then Item = Nothing Else Item = CType(mvarColl.Item(Index), bMutilatedCurrencyDetails)
         Catch ex As Exception
-            Throw VSTLError(ex, "Item", gModuleName)
+            Throw LANVOVEXError(ex, "Item", gModuleName)
         End Try
     End Function
 
@@ -63,7 +63,7 @@ Public Class bMutilatedCurrencyDetailsColl
             mvarColl.Remove(Index)
             Delete = True
         Catch ex As Exception
-            Throw VSTLError(ex, "Delete", gModuleName)
+            Throw LANVOVEXError(ex, "Delete", gModuleName)
         End Try
     End Function
 
@@ -86,7 +86,7 @@ Public Class bMutilatedCurrencyDetailsColl
             mvarColl.Add(clsTran)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "ADD", gModuleName)
+            Throw LANVOVEXError(ex, "ADD", gModuleName)
         End Try
     End Function
     Public Function Add(ByVal MutCurrDetails As bMutilatedCurrencyDetails) As Boolean
@@ -101,7 +101,7 @@ Public Class bMutilatedCurrencyDetailsColl
             mvarColl.Add(MutCurrDetails)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "ADD", gModuleName)
+            Throw LANVOVEXError(ex, "ADD", gModuleName)
         End Try
     End Function
 
@@ -116,14 +116,14 @@ Public Class bMutilatedCurrencyDetailsColl
             mvarColl.Remove(Index)
             Remove = True
         Catch ex As Exception
-            Throw VSTLError(ex, "Remove", gModuleName)
+            Throw LANVOVEXError(ex, "Remove", gModuleName)
         End Try
     End Function
     Public Sub Clear()
         Try
             mvarColl.Clear()
         Catch ex As Exception
-            Throw VSTLError(ex, "Clear", gModuleName)
+            Throw LANVOVEXError(ex, "Clear", gModuleName)
         End Try
     End Sub
 
@@ -161,7 +161,7 @@ Public Class bMutilatedCurrencyDetailsColl
             ' Returns True also when the master has no lines.
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "FillCollection", gModuleName)
+            Throw LANVOVEXError(ex, "FillCollection", gModuleName)
         End Try
     End Function
 
@@ -234,7 +234,7 @@ Public Class bMutilatedCurrencyDetailsColl
             'save the details now
             SaveCollection = conDetails.InsertUpdateRecord(rsData)
         Catch ex As Exception
-            Throw VSTLError(ex, "SaveCollection", gModuleName)
+            Throw LANVOVEXError(ex, "SaveCollection", gModuleName)
         End Try
     End Function
 

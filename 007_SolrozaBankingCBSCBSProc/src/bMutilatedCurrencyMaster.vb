@@ -216,7 +216,7 @@ Public Class bMutilatedCurrencyMaster
             If rsMain.Rows.Count = 0 Then Exit Try
             FillProperties(rsMain.Rows(0))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     Private Sub FillProperties(ByVal dr As DataRow)
@@ -250,7 +250,7 @@ Public Class bMutilatedCurrencyMaster
             ' FillRs, which writes 0 or less back as DBNull.
             If IsDBNull(dr("Opr")) Then Opr = 0 Else Opr = CInt(dr("Opr"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     Private Sub FillRs()
@@ -261,7 +261,7 @@ Public Class bMutilatedCurrencyMaster
             If rsMain.Rows.Count = 0 Then Exit Try
             FillRs(rsMain.Rows(0))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     Private Sub FillRs(ByVal dr As DataRow)
@@ -320,7 +320,7 @@ Public Class bMutilatedCurrencyMaster
             End If
             If Opr <= 0 Then dr("Opr") = DBNull.Value Else dr("Opr") = Opr
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     Public Function GetRecord(ByVal AutoNo As Integer) As Boolean
@@ -342,7 +342,7 @@ Public Class bMutilatedCurrencyMaster
             FillProperties()
             GetRecord = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             rsData = Nothing
         End Try
@@ -371,7 +371,7 @@ Public Class bMutilatedCurrencyMaster
             FillProperties()
             GetRecord = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             rsData = Nothing
         End Try
@@ -412,7 +412,7 @@ Public Class bMutilatedCurrencyMaster
                 InsertUpdateRecord = MutCurrDetailsColl.SaveCollection(UpdateMode)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             rsData = Nothing
         End Try
@@ -446,7 +446,7 @@ Public Class bMutilatedCurrencyMaster
                 IsValid = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         End Try
     End Function
 End Class

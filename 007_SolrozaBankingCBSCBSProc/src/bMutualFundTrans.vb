@@ -277,7 +277,7 @@ Public Class bMutualFundTrans
         Catch e As Exception
             ' Every failure is wrapped with the method and module names and rethrown, never
             ' swallowed.
-            Throw VSTLError(e, "FillProperties", gModuleName)
+            Throw LANVOVEXError(e, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -321,7 +321,7 @@ Public Class bMutualFundTrans
             rTable.Rows(0)("SUnits") = SUnits
             rTable = Nothing
         Catch e As Exception
-            Throw VSTLError(e, "FillRs", gModuleName)
+            Throw LANVOVEXError(e, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -342,7 +342,7 @@ Public Class bMutualFundTrans
             End If
             rsData = Nothing
         Catch e As Exception
-            Throw VSTLError(e, "GetRecord", gModuleName)
+            Throw LANVOVEXError(e, "GetRecord", gModuleName)
         End Try
         Return lRecordExist
     End Function
@@ -378,7 +378,7 @@ Public Class bMutualFundTrans
             rsData = Nothing
             Return lResult
         Catch e As Exception
-            Throw VSTLError(e, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(e, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -395,7 +395,7 @@ Public Class bMutualFundTrans
             rstemp = rData.GetAvailableFundForSell(pDPID, pClientId, pFundCode, pSchemeCode, pAuthorised, pStatus)
             Return rstemp
         Catch e As Exception
-            Throw VSTLError(e, "GetAvailableFundForSell", gModuleName)
+            Throw LANVOVEXError(e, "GetAvailableFundForSell", gModuleName)
         End Try
     End Function
 

@@ -135,7 +135,7 @@ Partial Public Class bNpaCal
             ' Returns True even when an insert returned False.
             GenerateProvVouchers = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateProvVouchers", g_modName)
+            Throw LANVOVEXError(ex, "GenerateProvVouchers", g_modName)
         Finally
         End Try
     End Function
@@ -247,7 +247,7 @@ Partial Public Class bNpaCal
 
 ExitProc:
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNPAInterestCrAc", g_modName)
+            Throw LANVOVEXError(ex, "GetNPAInterestCrAc", g_modName)
         Finally
             oAcType = Nothing
             oAc = Nothing
@@ -344,7 +344,7 @@ ExitProc:
                 End With
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateIntInd7Vouchers", g_modName)
+            Throw LANVOVEXError(ex, "GenerateIntInd7Vouchers", g_modName)
         Finally
             oAcType = Nothing
             reader = Nothing
@@ -516,7 +516,7 @@ ExitProc:
 ExitProc:
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Generate_Prov_VouchersIII", g_modName)
+            Throw LANVOVEXError(ex, "Generate_Prov_VouchersIII", g_modName)
         Finally
             reader = Nothing
             oNpaCal = Nothing

@@ -1255,8 +1255,8 @@ SkipOverDueInterest:
             Return True
         Catch ex As Exception
             ' Every failure, including a missing dtNPAList in list-only mode, is rethrown
-            ' through VSTLError with this method's name.
-            Throw VSTLError(ex, "NPAIdentificationForNPAWithAcType", g_modName)
+            ' through LANVOVEXError with this method's name.
+            Throw LANVOVEXError(ex, "NPAIdentificationForNPAWithAcType", g_modName)
         End Try
     End Function
 

@@ -15,7 +15,7 @@ Public Class bNPAIntMaster
 	Inherits BusinessCommon
 
 	''' <summary>
-	''' Passed to VSTLError with the method name on every rethrow.
+	''' Passed to LANVOVEXError with the method name on every rethrow.
 	''' </summary>
 	Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bNPAIntMaster"
 
@@ -210,7 +210,7 @@ Public Class bNPAIntMaster
 			Status = IIf(IsDBNull(rsMain.Rows(0)("Status").Value), 0, rsMain.Rows(0)("Status").Value)
 			NormalDate = IIf(IsDBNull(rsMain.Rows(0)("NormalDate").Value), System.DBNull.Value, rsMain.Rows(0)("NormalDate").Value)
 		Catch ex As Exception
-			Throw VSTLError(ex, "FillProperties", g_modName)
+			Throw LANVOVEXError(ex, "FillProperties", g_modName)
 		End Try
 	End Sub
 	''' <summary>
@@ -238,7 +238,7 @@ Public Class bNPAIntMaster
 			dr("Status").Value = IIf(Status = 0, System.DBNull.Value, Status)
 			dr("NormalDate").Value = NormalDate
 		Catch ex As Exception
-			Throw VSTLError(ex, "FillRs", g_modName)
+			Throw LANVOVEXError(ex, "FillRs", g_modName)
 		End Try
 	End Sub
     ''' <summary>
@@ -255,7 +255,7 @@ Public Class bNPAIntMaster
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             g_dbu = Nothing
         End Try
@@ -284,7 +284,7 @@ Public Class bNPAIntMaster
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordTop", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordTop", g_modName)
         Finally
             g_dbu = Nothing
         End Try
@@ -313,7 +313,7 @@ Public Class bNPAIntMaster
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "getNextAuto", g_modName)
+            Throw LANVOVEXError(ex, "getNextAuto", g_modName)
         Finally
             rsTemp = Nothing
             g_dbu = Nothing
@@ -341,7 +341,7 @@ Public Class bNPAIntMaster
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "getInterestPendingSince", g_modName)
+            Throw LANVOVEXError(ex, "getInterestPendingSince", g_modName)
         Finally
             rsTemp = Nothing
             g_dbu = Nothing
@@ -366,7 +366,7 @@ Public Class bNPAIntMaster
 				Exit Function
 			End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "getNpaIntPending", g_modName)
+			Throw LANVOVEXError(ex, "getNpaIntPending", g_modName)
 		Finally
 			rsTemp = Nothing
 			g_dbu = Nothing
@@ -405,7 +405,7 @@ Public Class bNPAIntMaster
 			End If
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+			Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
 		Finally
 			g_dbu = Nothing
 		End Try
@@ -420,7 +420,7 @@ Public Class bNPAIntMaster
             NPAIntReceiveOnMaster = g_dbu.GetNPAIntReceiveOnMaster(Acno)
             Exit Function
 		Catch ex As Exception
-			Throw VSTLError(ex, "NPAIntReceiveOnMaster", g_modName)
+			Throw LANVOVEXError(ex, "NPAIntReceiveOnMaster", g_modName)
 		Finally
 			g_dbu = Nothing
 		End Try

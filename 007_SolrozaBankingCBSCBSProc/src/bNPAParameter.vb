@@ -229,7 +229,7 @@ Public Class bNPAParameter
             Status = CShort(IIf(IsDBNull(rsMain.Rows(0)("Status").Value), 0, rsMain.Rows(0)("Status").Value))
             ReceivableIntReversReq = CByte(IIf(IsDBNull(rsMain.Rows(0)("ReceivableIntReversReq").Value), 0, rsMain.Rows(0)("ReceivableIntReversReq").Value))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
     ''' <summary>
@@ -263,7 +263,7 @@ Public Class bNPAParameter
             dr("Status").Value = IIf(Status = 0, DBNull.Value, Status)
             dr("ReceivableIntReversReq").Value = IIf(ReceivableIntReversReq = 0, DBNull.Value, ReceivableIntReversReq)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
     ''' <summary>
@@ -295,7 +295,7 @@ Public Class bNPAParameter
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             ' A new data-layer object is created for each call and released here.
             cnData = Nothing
@@ -307,7 +307,7 @@ Public Class bNPAParameter
             cnData = New Solroza.Banking.CBS.CBSData.dNPAParameter
             getNextAuto = cnData.getNextAuto()
         Catch ex As Exception
-            Throw VSTLError(ex, "getNextAuto", g_modName)
+            Throw LANVOVEXError(ex, "getNextAuto", g_modName)
         Finally
             cnData = Nothing
         End Try
@@ -318,7 +318,7 @@ Public Class bNPAParameter
             cnData = New Solroza.Banking.CBS.CBSData.dNPAParameter
             GetNpaTypeList = cnData.GetNpaTypeList()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNpaTypeList", g_modName)
+            Throw LANVOVEXError(ex, "GetNpaTypeList", g_modName)
         Finally
             cnData = Nothing
         End Try
@@ -329,7 +329,7 @@ Public Class bNPAParameter
             cnData = New Solroza.Banking.CBS.CBSData.dNPAParameter
             GetNewCode = cnData.GetNewCode()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNewCode", g_modName)
+            Throw LANVOVEXError(ex, "GetNewCode", g_modName)
         Finally
             cnData = Nothing
         End Try
@@ -354,7 +354,7 @@ Public Class bNPAParameter
             mblnAdded = cnData.InsertUpdateRecord(rsMain)
             InsertUpdateRecord = mblnAdded
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             cnData = Nothing
         End Try

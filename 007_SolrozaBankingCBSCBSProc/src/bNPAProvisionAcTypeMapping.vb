@@ -149,7 +149,7 @@ Public Class bNPAProvisionAcTypeMapping
             End If
             dNPAProvisionAcTypeMapping = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -179,7 +179,7 @@ Public Class bNPAProvisionAcTypeMapping
                 FillProperties()
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             dNPAProvisionAcTypeMapping = Nothing
         End Try
@@ -196,7 +196,7 @@ Public Class bNPAProvisionAcTypeMapping
             rsTemp = ddNPAMstMapping.GetList(npaCode, acType, provisionAcType)
             GetList = rsTemp
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             ddNPAMstMapping = Nothing
             rsTemp = Nothing

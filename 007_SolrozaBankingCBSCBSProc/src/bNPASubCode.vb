@@ -112,7 +112,7 @@ Public Class bNPASubCode
             End If
             dNPASubCode = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -142,7 +142,7 @@ Public Class bNPASubCode
                 FillProperties()
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             dNPASubCode = Nothing
         End Try
@@ -175,7 +175,7 @@ Public Class bNPASubCode
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
     End Sub
 
@@ -187,7 +187,7 @@ Public Class bNPASubCode
             rsTemp = dNPASubCode.GetList(0)
             GetList = rsTemp
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             dNPASubCode = Nothing
             rsTemp = Nothing

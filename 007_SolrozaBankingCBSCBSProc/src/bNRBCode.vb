@@ -62,7 +62,7 @@ Public Class bNRBCode
 #Region "Class Methods"
     ''' <summary>
     ''' Does nothing when rsMain is Nothing. Rows(0) is read outside the Try, so an empty table
-    ''' raises without VSTLError wrapping.
+    ''' raises without LANVOVEXError wrapping.
     ''' </summary>
     Private Sub FillProperties()
         Dim dr As DataRow
@@ -74,10 +74,10 @@ Public Class bNRBCode
                 Descr = CType(IIf(IsDBNull(dr("Descr")), "", dr("Descr")), String)
                 LangId = CType(IIf(IsDBNull(dr("LangId")), "", dr("LangId")), String)
                 ' NPR has no DBNull default. A null NPR fails the cast and is rethrown through
-                ' VSTLError.
+                ' LANVOVEXError.
                 NPR = CType(dr("NPR"), Byte)
             Catch ex As Exception
-                Throw VSTLError(ex, "FillProperties", gModuleName)
+                Throw LANVOVEXError(ex, "FillProperties", gModuleName)
             End Try
         End If
     End Sub
@@ -109,7 +109,7 @@ Public Class bNRBCode
                     dr("NPR") = NPR
                 End If
             Catch ex As Exception
-                Throw VSTLError(ex, "FillRs", gModuleName)
+                Throw LANVOVEXError(ex, "FillRs", gModuleName)
             End Try
         End If
     End Sub
@@ -133,7 +133,7 @@ Public Class bNRBCode
             vRs = Nothing
             Return rsRet
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -155,7 +155,7 @@ Public Class bNRBCode
             FillProperties()
             vRs = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     Public Function GetAutoNo() As Integer
@@ -165,7 +165,7 @@ Public Class bNRBCode
             GetAutoNo = vRs.GetAutoNo()
         Catch ex As Exception
             ' Errors are tagged "AutoNo" rather than with the method name.
-            Throw VSTLError(ex, "AutoNo", gModuleName)
+            Throw LANVOVEXError(ex, "AutoNo", gModuleName)
         Finally
             vRs = Nothing
         End Try

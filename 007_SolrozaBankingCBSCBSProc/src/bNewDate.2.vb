@@ -340,7 +340,7 @@ Partial Public Class bNewDate
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "FDRequestRenewal", gModuleName)
+            Throw LANVOVEXError(ex, "FDRequestRenewal", gModuleName)
             
         Finally
             'UPGRADE_NOTE: Object rsMain may not be destroyed until it is garbage collected. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6E35BFF6-CD74-4B09-9689-3E1A43DF8969"'
@@ -362,7 +362,7 @@ Partial Public Class bNewDate
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FriTransReversal", gModuleName)
+            Throw LANVOVEXError(ex, "FriTransReversal", gModuleName)
 
         Finally
             'UPGRADE_NOTE: Object rsMain may not be destroyed until it is garbage collected. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6E35BFF6-CD74-4B09-9689-3E1A43DF8969"'
@@ -398,7 +398,7 @@ ErrHandler:
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "VaultClos2Open", gModuleName)
+            Throw LANVOVEXError(ex, "VaultClos2Open", gModuleName)
 
         End Try
 

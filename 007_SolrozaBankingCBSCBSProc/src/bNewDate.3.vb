@@ -232,7 +232,7 @@ Partial Public Class bNewDate
             Exit Sub
 
         Catch Excep As Exception
-            Throw VSTLError(Excep, "LienPayment", gModuleName)
+            Throw LANVOVEXError(Excep, "LienPayment", gModuleName)
         Finally
             bLien = Nothing
             objIntCalc = Nothing
@@ -340,7 +340,7 @@ Partial Public Class bNewDate
             Next
 
         Catch Excep As Exception
-            Throw VSTLError(Excep, "LoanInstallmentDueDate", gModuleName)
+            Throw LANVOVEXError(Excep, "LoanInstallmentDueDate", gModuleName)
         Finally
 
             rsMain = Nothing
@@ -455,7 +455,7 @@ Partial Public Class bNewDate
 
             End With
         Catch Excep As Exception
-            Throw VSTLError(Excep, "MakeDeposit", gModuleName)
+            Throw LANVOVEXError(Excep, "MakeDeposit", gModuleName)
         Finally
             objDepositMaster = Nothing
         End Try
@@ -586,7 +586,7 @@ Partial Public Class bNewDate
             Exit Sub
 
         Catch Excep As Exception
-            Throw VSTLError(Excep, "NewDeposit", gModuleName)
+            Throw LANVOVEXError(Excep, "NewDeposit", gModuleName)
         Finally
             rsMain = Nothing
             ObjBCh = Nothing

@@ -77,7 +77,7 @@ Partial Public Class bNewDate
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RDInstallmentDueDate", gModuleName)
+            Throw LANVOVEXError(ex, "RDInstallmentDueDate", gModuleName)
         Finally
             rsMain = Nothing
             rsMaster = Nothing
@@ -225,7 +225,7 @@ Partial Public Class bNewDate
             DepositNumber = rsMaster.DepositNumber
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "SaveDeposit", gModuleName)
+            Throw LANVOVEXError(ex, "SaveDeposit", gModuleName)
         Finally
             rsMaster = Nothing
             rsSB = Nothing

@@ -416,7 +416,7 @@ NextRecord:
             Call objNewDate.UpdateCrIntDateForTODAppl(0, CurrentDate)
             Exit Sub
         Catch ex As Exception
-            Throw VSTLError(ex, CurrentLoc, gModuleName)
+            Throw LANVOVEXError(ex, CurrentLoc, gModuleName)
         Finally
             ' rsMain is a shared field, so it is cleared on every exit.
             rsAppl = Nothing
@@ -601,7 +601,7 @@ NextRecord:
             Next
             Exit Sub
         Catch ex As Exception
-            Throw VSTLError(ex, CurrentLoc, gModuleName)
+            Throw LANVOVEXError(ex, CurrentLoc, gModuleName)
         Finally
             rsMain = Nothing
         End Try

@@ -125,7 +125,7 @@ Partial Public Class bNewDate
             End With
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "DailyTransaction", gModuleName)
+            Throw LANVOVEXError(ex, "DailyTransaction", gModuleName)
         End Try
     End Function
 
@@ -293,7 +293,7 @@ Partial Public Class bNewDate
             objNewDate.UpdateRecord(rsMain)
             Exit Try
         Catch ex As Exception
-            Throw VSTLError(ex, "FDInterestFutureAdvChequesPaid", gModuleName)
+            Throw LANVOVEXError(ex, "FDInterestFutureAdvChequesPaid", gModuleName)
         Finally
             rsMain = Nothing
         End Try
@@ -329,7 +329,7 @@ Partial Public Class bNewDate
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateDepositMst", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateDepositMst", gModuleName)
         End Try
     End Function
 
@@ -521,7 +521,7 @@ ErrLine:
 ErrLine:
             Next
         Catch ex As Exception
-            Throw VSTLError(ex, "MinBalanceCharges", gModuleName)
+            Throw LANVOVEXError(ex, "MinBalanceCharges", gModuleName)
         Finally
             rsMain = Nothing
             objchargecal = Nothing

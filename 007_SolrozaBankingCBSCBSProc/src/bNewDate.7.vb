@@ -65,7 +65,7 @@ Partial Public Class bNewDate
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, ProcName, gModuleName)
+            Throw LANVOVEXError(ex, ProcName, gModuleName)
 
         Finally
             rsTemp = Nothing
@@ -98,7 +98,7 @@ Partial Public Class bNewDate
             End If
             objInt = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, ProcName, gModuleName)
+            Throw LANVOVEXError(ex, ProcName, gModuleName)
         Finally
             objInt = Nothing
         End Try
@@ -204,7 +204,7 @@ Partial Public Class bNewDate
             Next
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, ProcName, gModuleName)
+            Throw LANVOVEXError(ex, ProcName, gModuleName)
         Finally
             objNewDate = Nothing
         End Try
@@ -462,7 +462,7 @@ ERR_PROC:
             End If
             vStatus = True
         Catch ex As Exception
-            Throw VSTLError(ex, ProcName, gModuleName)
+            Throw LANVOVEXError(ex, ProcName, gModuleName)
         Finally
             vObjBullionRates = Nothing
             vObjBullionStocks = Nothing
@@ -537,7 +537,7 @@ ERR_PROC:
             vObjSTaxApplyLog = Nothing
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, ProcName, gModuleName)
+            Throw LANVOVEXError(ex, ProcName, gModuleName)
         End Try
     End Function
 
@@ -547,7 +547,7 @@ ERR_PROC:
             objNewDate.InterestTODExpired(Me.WorkingDate)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, ProcName, gModuleName)
+            Throw LANVOVEXError(ex, ProcName, gModuleName)
         End Try
     End Function
 
@@ -569,7 +569,7 @@ ERR_PROC:
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, ProcName, gModuleName)
+            Throw LANVOVEXError(ex, ProcName, gModuleName)
         Finally
             vObjSTax = Nothing
             vRs = Nothing

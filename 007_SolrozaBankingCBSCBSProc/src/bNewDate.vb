@@ -240,7 +240,7 @@ Partial Public Class bNewDate
             TransferBatchNumber = 0
 
         Catch ex As Exception
-            Throw VSTLError(ex, "TransferIntoAccount", gModuleName)
+            Throw LANVOVEXError(ex, "TransferIntoAccount", gModuleName)
         Finally
             rsMain = Nothing
             rsCr = Nothing
@@ -519,7 +519,7 @@ Partial Public Class bNewDate
             Next
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FDAutoRenewal", gModuleName)
+            Throw LANVOVEXError(ex, "FDAutoRenewal", gModuleName)
         Finally
             rsMain = Nothing
         End Try

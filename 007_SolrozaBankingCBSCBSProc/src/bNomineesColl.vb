@@ -45,7 +45,7 @@ Public Class bNomineesColl
             End If
             Exit Function
         Catch e As Exception
-            Throw VSTLError(e, "Item", g_modName)
+            Throw LANVOVEXError(e, "Item", g_modName)
         End Try
     End Function
     Public Function Delete(ByVal Index As Short) As Boolean
@@ -54,7 +54,7 @@ Public Class bNomineesColl
             Delete = True
             Exit Function
         Catch e As Exception
-            Throw VSTLError(e, "Delete", g_modName)
+            Throw LANVOVEXError(e, "Delete", g_modName)
         End Try
     End Function
     Public Function Add(ByVal pAuto As Integer, ByVal pBranchCode As Integer, ByVal pAcNo As Double, ByVal pName As String, _
@@ -104,7 +104,7 @@ Public Class bNomineesColl
             Add = True
 
         Catch e As Exception
-            Throw VSTLError(e, "ADD", g_modName)
+            Throw LANVOVEXError(e, "ADD", g_modName)
         Finally
             pNominees = Nothing
         End Try
@@ -133,7 +133,7 @@ Public Class bNomineesColl
             strList = GetStrings(oNominees.GetList(pAcNo, pSerialNumber), "^", "|")
             FillCollection(strList)
         Catch e As Exception
-            Throw VSTLError(e, "GetRecords", g_modName)
+            Throw LANVOVEXError(e, "GetRecords", g_modName)
         Finally
             oNominees = Nothing
         End Try
@@ -155,7 +155,7 @@ Public Class bNomineesColl
                 bAns = Add(vElements(0), Val(vElements(1)), Val(vElements(2)), vElements(3), vElements(4), vElements(5), vElements(6), Val(vElements(7)), Val(vElements(8)), Val(vElements(9)), Val(vElements(10)), Val(vElements(12)), vElements(13), Val(vElements(14)), vElements(15), Val(vElements(16)))
             Next
         Catch e As Exception
-            Throw VSTLError(e, "FillCollection", g_modName)
+            Throw LANVOVEXError(e, "FillCollection", g_modName)
         Finally
             vLines = Nothing
             vElements = Nothing
@@ -172,7 +172,7 @@ Public Class bNomineesColl
                 Next
             End If
         Catch e As Exception
-            Throw VSTLError(e, "RemoveContents", g_modName)
+            Throw LANVOVEXError(e, "RemoveContents", g_modName)
         Finally
             lngIdx = Nothing
         End Try
@@ -295,7 +295,7 @@ Public Class bNomineesColl
             Save = True
 
         Catch e As Exception
-            Throw VSTLError(e, "Save", g_modName)
+            Throw LANVOVEXError(e, "Save", g_modName)
         Finally
             lngCnt = Nothing
             oNominees = Nothing

@@ -12,7 +12,7 @@ Public Class bNpaAcMaster
     Inherits BusinessCommon
 
     ''' <summary>
-    ''' Passed to VSTLError so that wrapped exceptions name this class along with the method.
+    ''' Passed to LANVOVEXError so that wrapped exceptions name this class along with the method.
     ''' </summary>
     Private Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bNpaAcMaster"
 
@@ -226,7 +226,7 @@ Public Class bNpaAcMaster
             Operator_Renamed = IIf(IsDBNull(rsMain.Rows(0).Item("Operator").Value), 0, rsMain.Rows(0).Item("Operator").Value)
             Supervisor = IIf(IsDBNull(rsMain.Rows(0).Item("Supervisor").Value), 0, rsMain.Rows(0).Item("Supervisor").Value)
         Catch exc As Exception
-            Throw VSTLError(exc, "FillProperties", g_modName)
+            Throw LANVOVEXError(exc, "FillProperties", g_modName)
         End Try
     End Sub
     ''' <summary>
@@ -266,7 +266,7 @@ Public Class bNpaAcMaster
             dr("Operator").Value = IIf(Operator_Renamed = 0, DBNull.Value, Operator_Renamed)
             dr("Supervisor").Value = IIf(Supervisor = 0, DBNull.Value, Supervisor)
         Catch exc As Exception
-            Throw VSTLError(exc, "FillRs", g_modName)
+            Throw LANVOVEXError(exc, "FillRs", g_modName)
         End Try
     End Sub
     ''' <summary>
@@ -287,7 +287,7 @@ Public Class bNpaAcMaster
                 Return False
             End If
         Catch exc As Exception
-            Throw VSTLError(exc, "GetRecord", g_modName)
+            Throw LANVOVEXError(exc, "GetRecord", g_modName)
         Finally
             d = Nothing
         End Try
@@ -301,7 +301,7 @@ Public Class bNpaAcMaster
             d = New dNpaAcMaster
             Return CInt(d.getNextAuto + 1)
         Catch exc As Exception
-            Throw VSTLError(exc, "getNextAuto", g_modName)
+            Throw LANVOVEXError(exc, "getNextAuto", g_modName)
         Finally
             d = Nothing
         End Try
@@ -312,7 +312,7 @@ Public Class bNpaAcMaster
             d = New dNpaAcMaster
             Return d.GetAutoNo(NpaDate, Acno)
         Catch exc As Exception
-            Throw VSTLError(exc, "GetAutoNo", g_modName)
+            Throw LANVOVEXError(exc, "GetAutoNo", g_modName)
         Finally
             d = Nothing
         End Try
@@ -342,7 +342,7 @@ Public Class bNpaAcMaster
             s = d.InsertUpdateRecord(rsMain)
             Return s
         Catch exc As Exception
-            Throw VSTLError(exc, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(exc, "InsertUpdateRecord", g_modName)
         Finally
             d = Nothing
         End Try

@@ -2017,7 +2017,7 @@ Partial Public Class bNpaCal
         Catch ex As Exception
             ' All failures are wrapped and rethrown with this method's name. Finally only
             ' drops references, so nothing written earlier is undone here.
-            Throw VSTLError(ex, "NPAIdentificationForNonNPAWithAcType", g_modName)
+            Throw LANVOVEXError(ex, "NPAIdentificationForNonNPAWithAcType", g_modName)
         Finally
             objNPAParameter = Nothing
             objDa = Nothing

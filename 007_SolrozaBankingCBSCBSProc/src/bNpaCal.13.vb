@@ -387,7 +387,7 @@ Partial Public Class bNpaCal
         Catch ex As Exception
             ' The exception is wrapped with the function and module names before it is
             ' rethrown.
-            Throw VSTLError(ex, "NPAIdentificationForNonNPAWithAcType", g_modName)
+            Throw LANVOVEXError(ex, "NPAIdentificationForNonNPAWithAcType", g_modName)
         Finally
             biNPAParam = Nothing
             biNpaReason9 = Nothing

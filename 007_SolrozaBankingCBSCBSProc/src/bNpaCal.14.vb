@@ -376,7 +376,7 @@ Partial Public Class bNpaCal
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "NPAIdentificationForNPAWithAcType", g_modName)
+            Throw LANVOVEXError(ex, "NPAIdentificationForNPAWithAcType", g_modName)
         End Try
 
     End Function
@@ -517,7 +517,7 @@ Partial Public Class bNpaCal
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateProvVouchersFORAB", g_modName)
+            Throw LANVOVEXError(ex, "GenerateProvVouchersFORAB", g_modName)
         Finally
             objNpaCal = Nothing
             objAccountType = Nothing

@@ -41,7 +41,7 @@ Partial Public Class bNpaCal
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNPAAccount", g_modName)
+            Throw LANVOVEXError(ex, "GetNPAAccount", g_modName)
         Finally
             clsAcType = Nothing
             clsNPA = Nothing
@@ -154,7 +154,7 @@ Partial Public Class bNpaCal
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CustomerOthAcNPAMarking", g_modName)
+            Throw LANVOVEXError(ex, "CustomerOthAcNPAMarking", g_modName)
         Finally
             dtNPAProjectionData = Nothing
             clsAccountMaster = Nothing
@@ -231,7 +231,7 @@ Partial Public Class bNpaCal
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ReversInt7Voucher", g_modName)
+            Throw LANVOVEXError(ex, "ReversInt7Voucher", g_modName)
         Finally
             If Not clsAcType Is Nothing Then
                 clsAcType.Dispose()
@@ -376,7 +376,7 @@ Partial Public Class bNpaCal
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateClaimVouchers", g_modName)
+            Throw LANVOVEXError(ex, "GenerateClaimVouchers", g_modName)
         Finally
             dtClaimData = Nothing
             clsNPACal = Nothing
@@ -505,7 +505,7 @@ Partial Public Class bNpaCal
 ExitFunction:
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateInterestReverseVouchers", g_modName)
+            Throw LANVOVEXError(ex, "GenerateInterestReverseVouchers", g_modName)
         Finally
             clsAccountTypeData = Nothing
             dtAcType = Nothing
@@ -545,7 +545,7 @@ ExitFunction:
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "getOverdueDays", g_modName)
+            Throw LANVOVEXError(ex, "getOverdueDays", g_modName)
         End Try
     End Function
 

@@ -67,7 +67,7 @@ Partial Public Class bNpaCal
                 objAcNpa.MarkAccountNPA(pAcno, mNPACode, pWorkingDate, 0, mDrIntIndicator, mNPASubCode)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkCustomerOtherAccount", g_modName)
+            Throw LANVOVEXError(ex, "MarkCustomerOtherAccount", g_modName)
         End Try
     End Sub
 End Class

@@ -443,7 +443,7 @@ Lp2:
         Catch ex As Exception
             ' Errors are wrapped with this routine's name and the module name and then rethrown,
             ' so callers never get False for an exception.
-            Throw VSTLError(ex, "nptCalculation", g_modName)
+            Throw LANVOVEXError(ex, "nptCalculation", g_modName)
         Finally
 
             ' References are dropped here whether the run finished, stopped or failed.

@@ -48,7 +48,7 @@ Partial Public Class bNpaCal
             NpaError = NpaError & Err.Number & Err.Description & Err.LastDllError & "^"
             ' Logged first, then rethrown, so construction fails rather than returning a half-set
             ' instance.
-            Throw VSTLError(exp, "New", g_modName)
+            Throw LANVOVEXError(exp, "New", g_modName)
         End Try
     End Sub
 

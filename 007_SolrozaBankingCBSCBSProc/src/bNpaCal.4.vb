@@ -390,7 +390,7 @@ TheNext:
 ExitSub:
         Catch ex As Exception
             ' Every failure is rethrown wrapped, so a caller never gets False for an exception.
-            Throw VSTLError(ex, "nptCalculation", g_modName)
+            Throw LANVOVEXError(ex, "nptCalculation", g_modName)
         Finally
             intDate = Nothing
             nPaDate = Nothing

@@ -288,7 +288,7 @@ Partial Public Class bNpaCal
             objAc.InsertUpdateRecord(DataUpdateEnum.enuUpdate)
             MarkNPA = True
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkNPA", g_modName)
+            Throw LANVOVEXError(ex, "MarkNPA", g_modName)
         Finally
             objCust = Nothing
             objN = Nothing
@@ -343,7 +343,7 @@ Partial Public Class bNpaCal
             End If
             CreatGlPlVoucher = True
         Catch ex As Exception
-            Throw VSTLError(ex, "CreatGlPlVoucher", g_modName)
+            Throw LANVOVEXError(ex, "CreatGlPlVoucher", g_modName)
         Finally
             objTrn = Nothing
         End Try

@@ -108,9 +108,9 @@ Partial Public Class bNpaCal
             FileClose(fn)
             UpdateNpaRevers = True
         Catch ex As Exception
-            ' Every failure is wrapped by VSTLError with the method and module name, then
+            ' Every failure is wrapped by LANVOVEXError with the method and module name, then
             ' rethrown. Callers only see False for failed updates.
-            Throw VSTLError(ex, "UpdateNpaRevers", g_modName)
+            Throw LANVOVEXError(ex, "UpdateNpaRevers", g_modName)
         Finally
             ' Clearing the references releases them for collection. Nothing is disposed here.
             If bNpaProv IsNot Nothing Then bNpaProv = Nothing
@@ -143,7 +143,7 @@ Partial Public Class bNpaCal
             End If
             NpaAcCachReceive = True
         Catch ex As Exception
-            Throw VSTLError(ex, "NpaAcCachReceive", g_modName)
+            Throw LANVOVEXError(ex, "NpaAcCachReceive", g_modName)
         Finally
             If dmp IsNot Nothing Then dmp = Nothing
             If da IsNot Nothing Then da = Nothing
@@ -171,7 +171,7 @@ Partial Public Class bNpaCal
             Loop
             InterestToNpaInt = True
         Catch ex As Exception
-            Throw VSTLError(ex, "InterestToNpaInt", g_modName)
+            Throw LANVOVEXError(ex, "InterestToNpaInt", g_modName)
         Finally
             If dn IsNot Nothing Then dn = Nothing
             If dpc IsNot Nothing Then dpc = Nothing
@@ -187,7 +187,7 @@ Partial Public Class bNpaCal
             ' ListAll asks the data layer for every reason entry, not a filtered subset.
             Return da.GetNpaReasionList(myListOptions.ListAll)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNpaResionList", g_modName)
+            Throw LANVOVEXError(ex, "GetNpaResionList", g_modName)
         Finally
             If da IsNot Nothing Then da = Nothing
         End Try
@@ -199,7 +199,7 @@ Partial Public Class bNpaCal
             ' ListAll asks the data layer for every code entry.
             Return da.GetNpaCodeList(myListOptions.ListAll)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNpaCodeList", g_modName)
+            Throw LANVOVEXError(ex, "GetNpaCodeList", g_modName)
         Finally
             If da IsNot Nothing Then da = Nothing
         End Try
@@ -212,7 +212,7 @@ Partial Public Class bNpaCal
             ' Both bounds are passed straight to the data layer. No ordering check is made here.
             Return dln.GetLDRecordSet(StAcno, EndAcno)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLDRecordSet", g_modName)
+            Throw LANVOVEXError(ex, "GetLDRecordSet", g_modName)
         Finally
             If dln IsNot Nothing Then dln = Nothing
         End Try
@@ -271,7 +271,7 @@ Partial Public Class bNpaCal
             '=====================================================
             InterestReceiveCheck = True
         Catch ex As Exception
-            Throw VSTLError(ex, "InterestReceiveCheck", g_modName)
+            Throw LANVOVEXError(ex, "InterestReceiveCheck", g_modName)
         Finally
             If da IsNot Nothing Then da = Nothing
             WorkingDate = Nothing
@@ -325,7 +325,7 @@ Partial Public Class bNpaCal
             Next
             IntMasterReceive = True
         Catch ex As Exception
-            Throw VSTLError(ex, "IntMasterReceive", g_modName)
+            Throw LANVOVEXError(ex, "IntMasterReceive", g_modName)
         Finally
             If dmp IsNot Nothing Then dmp = Nothing
             If dp IsNot Nothing Then dp = Nothing
@@ -368,7 +368,7 @@ Partial Public Class bNpaCal
             Next
             NpaIntMasterReceive = True
         Catch ex As Exception
-            Throw VSTLError(ex, "NpaIntMasterReceive", g_modName)
+            Throw LANVOVEXError(ex, "NpaIntMasterReceive", g_modName)
         Finally
             If dmp IsNot Nothing Then dmp = Nothing
             If dp IsNot Nothing Then dp = Nothing
@@ -422,7 +422,7 @@ Partial Public Class bNpaCal
             '=====================================================
             interestReversCheck = True
         Catch ex As Exception
-            Throw VSTLError(ex, "NpaIntMasterReceive", g_modName)
+            Throw LANVOVEXError(ex, "NpaIntMasterReceive", g_modName)
         Finally
             If im IsNot Nothing Then im = Nothing
             If dn IsNot Nothing Then dn = Nothing

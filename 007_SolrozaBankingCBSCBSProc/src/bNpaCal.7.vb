@@ -39,7 +39,7 @@ Partial Public Class bNpaCal
             Next
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "IntMasterReceive", g_modName)
+            Throw LANVOVEXError(ex, "IntMasterReceive", g_modName)
         Finally
             Dt = Nothing
             Interest = Nothing

@@ -921,7 +921,7 @@ Partial Public Class bNpaCal
         Catch ex As Exception
             ' Any failure is rethrown wrapped with this method's name, so the caller sees no
             ' partial result as success.
-            Throw VSTLError(ex, "NPAIdentificationForNONNPA", g_modName)
+            Throw LANVOVEXError(ex, "NPAIdentificationForNONNPA", g_modName)
         Finally
             objNPAPiPM = Nothing : objNPAReason = Nothing : objNPAProv = Nothing : objNPAAcMaster = Nothing
             objInterestMaster = Nothing : objNPAPara = Nothing : objNPAParam = Nothing : objAccountMaster = Nothing

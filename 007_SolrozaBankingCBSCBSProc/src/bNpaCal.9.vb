@@ -2198,7 +2198,7 @@ AA:
         Catch ex As Exception
             ' Any failure is rethrown, wrapped with the method name. This method opens no
             ' transaction of its own and undoes nothing already written before the failure.
-            Throw VSTLError(ex, "NPAIdentificationForNPA", g_modName)
+            Throw LANVOVEXError(ex, "NPAIdentificationForNPA", g_modName)
         End Try
 
     End Function

@@ -12,7 +12,7 @@ Public Class bNpaProvisionMaster
     Inherits BusinessCommon
 
     ''' <summary>
-    ''' Passed to every VSTLError call so a wrapped error names this class along with the method.
+    ''' Passed to every LANVOVEXError call so a wrapped error names this class along with the method.
     ''' </summary>
     Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bNpaProvisionMaster"
 
@@ -229,7 +229,7 @@ Public Class bNpaProvisionMaster
         Catch ex As Exception
             ' The error is rethrown wrapped with the method and class name, and no property is
             ' reset, so a failure partway through leaves earlier fields already filled.
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
 
     End Sub
@@ -292,7 +292,7 @@ Public Class bNpaProvisionMaster
             GetAutoNo = objData.GetAutoNo(WorkingDate, Acno, ProNature)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAutoNo", g_modName)
+            Throw LANVOVEXError(ex, "GetAutoNo", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -310,7 +310,7 @@ Public Class bNpaProvisionMaster
             getPrevProvisionAuto = objData.getPrevProvisionAuto(Acno, NpaNature)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "getPrevProvisionAuto", g_modName)
+            Throw LANVOVEXError(ex, "getPrevProvisionAuto", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -339,7 +339,7 @@ Public Class bNpaProvisionMaster
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -357,7 +357,7 @@ Public Class bNpaProvisionMaster
             getNextAuto = objData.getNextAuto
 
         Catch ex As Exception
-            Throw VSTLError(ex, "getNextAuto", g_modName)
+            Throw LANVOVEXError(ex, "getNextAuto", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -390,7 +390,7 @@ Public Class bNpaProvisionMaster
             InsertUpdateRecord = blnSuccess
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             objData = Nothing
         End Try

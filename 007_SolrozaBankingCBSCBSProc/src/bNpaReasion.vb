@@ -71,7 +71,7 @@ Public Class bNpaReasion
             LoanApply = CType(IIf(IsDBNull(rsMain.Rows(0)("LoanApply")), 0, rsMain.Rows(0)("LoanApply")), Short)
             AdvApply = CType(IIf(IsDBNull(rsMain.Rows(0)("AdvApply")), 0, rsMain.Rows(0)("AdvApply")), Short)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
     ''' <summary>
@@ -87,7 +87,7 @@ Public Class bNpaReasion
             dr("LoanApply") = IIf(LoanApply = 0, DBNull.Value, LoanApply)
             dr("AdvApply") = IIf(AdvApply = 0, DBNull.Value, AdvApply)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
     Public Function GetRecord(ByRef PrimKey As Short) As Boolean
@@ -99,7 +99,7 @@ Public Class bNpaReasion
             ' the properties keep their previous values.
             If rsMain.Rows.Count Then FillProperties() : GetRecord = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             vRs = Nothing
         End Try
@@ -121,7 +121,7 @@ Public Class bNpaReasion
             ret = vRs.InsertUpdateRecord(rsMain)
             Return ret
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             vRs = Nothing
         End Try

@@ -60,7 +60,7 @@ Partial Public Class bocc
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetCPLimit", g_modName)
+            Throw LANVOVEXError(ex, "fGetCPLimit", g_modName)
         Finally
             mbillsLimit = Nothing
             lBillLimitType = 0
@@ -249,7 +249,7 @@ Partial Public Class bocc
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             docc = Nothing
         End Try
@@ -416,7 +416,7 @@ Partial Public Class bocc
             InsertUpdateRecord = updated
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             docc = Nothing
         End Try
@@ -511,7 +511,7 @@ Partial Public Class bocc
 
             InsUpdDueDtChange = updated
         Catch ex As Exception
-            Throw VSTLError(ex, "InsUpdDueDtChange ", g_modName)
+            Throw LANVOVEXError(ex, "InsUpdDueDtChange ", g_modName)
         Finally
             dOcc = Nothing
             rsHist = Nothing

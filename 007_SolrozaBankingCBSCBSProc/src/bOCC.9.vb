@@ -65,7 +65,7 @@ Partial Public Class bocc
                 End If
             End If
         Catch Excep As Exception
-            Throw VSTLError(Excep, "fMarkOCCAsRecOnICCRealise", g_modName)
+            Throw LANVOVEXError(Excep, "fMarkOCCAsRecOnICCRealise", g_modName)
         Finally
             lDocc = Nothing
         End Try
@@ -94,7 +94,7 @@ Partial Public Class bocc
                 End If
             End If
         Catch Excep As Exception
-            Throw VSTLError(Excep, "fGetRecOnBrChqNo", g_modName)
+            Throw LANVOVEXError(Excep, "fGetRecOnBrChqNo", g_modName)
         Finally
             lDocc = Nothing
         End Try
@@ -118,7 +118,7 @@ Partial Public Class bocc
             End If
             fMarkAsICCRecInOCC = True
         Catch Excep As Exception
-            Throw VSTLError(Excep, "fMarkAsICCRecInOCC", g_modName)
+            Throw LANVOVEXError(Excep, "fMarkAsICCRecInOCC", g_modName)
         Finally
             lDocc = Nothing
         End Try
@@ -164,7 +164,7 @@ Partial Public Class bocc
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckOprSprLevels", g_modName)
+            Throw LANVOVEXError(ex, "CheckOprSprLevels", g_modName)
         Finally
             usr = Nothing
         End Try
@@ -175,7 +175,7 @@ Partial Public Class bocc
             Dim OCC As New docc
             GetNewScheduleNo = OCC.GetNewScheduleNo(Year)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNewScheduleNo", g_modName)
+            Throw LANVOVEXError(ex, "GetNewScheduleNo", g_modName)
         End Try
     End Function
 
@@ -184,7 +184,7 @@ Partial Public Class bocc
             Dim OCC As New docc
             UpdateOccSchdNo = OCC.UpdateOccSchdNo(Dt)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateOccSchdNo", g_modName)
+            Throw LANVOVEXError(ex, "UpdateOccSchdNo", g_modName)
         End Try
     End Function
 End Class

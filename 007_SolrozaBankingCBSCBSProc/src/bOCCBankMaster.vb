@@ -53,7 +53,7 @@ Inherits BusinessCommon
                 BankName = IIf(IsDBNull(.Item("BankName")), "", .Item("BankName"))
             End With
         Catch Excep As Exception
-            Throw VSTLError(Excep, "FillProperties", gModuleName)
+            Throw LANVOVEXError(Excep, "FillProperties", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -69,7 +69,7 @@ Inherits BusinessCommon
                 .Item("BankName") = BankName
             End With
         Catch Excep As Exception
-            Throw VSTLError(Excep, "FillRs", gModuleName)
+            Throw LANVOVEXError(Excep, "FillRs", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -88,7 +88,7 @@ Inherits BusinessCommon
                 GetRecord = False
             End If
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetRecord", gModuleName)
+            Throw LANVOVEXError(Excep, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByVal UpdateMode As Enums.EnumClass.DataUpdateEnum) As Boolean
@@ -134,7 +134,7 @@ Inherits BusinessCommon
             DOCCBankMaster = Nothing
             Return True
         Catch Excep As Exception
-            Throw VSTLError(Excep, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(Excep, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -163,7 +163,7 @@ Inherits BusinessCommon
                 bChangeHist.AddChanges(9999, RowId, "OCCBankMaster", "BankName", oldBankName, "Old BankName: " & oldBankName, BankName, "New BankName: " & BankName, 0, 0, EffDate, Operator_Renamed, Operator_Renamed, 1, NodeId, System.DBNull.Value, mvarBankCode, 0, 0, Nothing)
             End If
         Catch Excep As Exception
-            Throw VSTLError(Excep, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(Excep, "RecordChanges", gModuleName)
         End Try
     End Sub
     Public Function GetList(ByVal intListOpt As Enums.EnumClass.myListOptions) As DataTable
@@ -172,7 +172,7 @@ Inherits BusinessCommon
             DOCCBankMaster = New dOCCBankMaster
             GetList = DOCCBankMaster.GetList(intListOpt)
         Catch Excep As Exception
-            Throw VSTLError(Excep, "GetList", gModuleName)
+            Throw LANVOVEXError(Excep, "GetList", gModuleName)
         End Try
     End Function
 

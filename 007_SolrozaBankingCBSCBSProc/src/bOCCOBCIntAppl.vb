@@ -159,7 +159,7 @@ Public Class bOCCOBCIntAppl : Inherits BusinessCommon
                 iCount = iCount + 1
             Loop
         Catch ex As Exception
-            Throw VSTLError(ex, "PrdInterestCalc", g_modName)
+            Throw LANVOVEXError(ex, "PrdInterestCalc", g_modName)
         Finally
             rsLocOCC = Nothing
         End Try
@@ -177,7 +177,7 @@ Public Class bOCCOBCIntAppl : Inherits BusinessCommon
                 vIntAmt(Month(I1), Day(I1)) = vPurAmt(Month(I1), Day(I1)) * vIntRate(Month(I1), Day(I1)) / 36500
             Next I1
         Catch ex As Exception
-            Throw VSTLError(ex, "fCalcIntAmt", g_modName)
+            Throw LANVOVEXError(ex, "fCalcIntAmt", g_modName)
         End Try
     End Function
 
@@ -186,7 +186,7 @@ Public Class bOCCOBCIntAppl : Inherits BusinessCommon
         Try
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fFindProductDays", g_modName)
+            Throw LANVOVEXError(ex, "fFindProductDays", g_modName)
 
         Finally
 
@@ -235,7 +235,7 @@ Public Class bOCCOBCIntAppl : Inherits BusinessCommon
             Next
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fFindProductDays", g_modName)
+            Throw LANVOVEXError(ex, "fFindProductDays", g_modName)
 
         Finally
             vIntTbl = Nothing
@@ -319,7 +319,7 @@ Public Class bOCCOBCIntAppl : Inherits BusinessCommon
             vMtlyTotal = vMtlyTotal + vMtlyIntAmt
             Me.PrintFile(1, "   Bill Total                             ############.##", vMtlyTotal)
         Catch ex As Exception
-            Throw VSTLError(ex, "sPrintInt", g_modName)
+            Throw LANVOVEXError(ex, "sPrintInt", g_modName)
 
         Finally
             vXDt = Nothing
@@ -366,7 +366,7 @@ Public Class bOCCOBCIntAppl : Inherits BusinessCommon
             Me.PrintFile(1, " Bill Total                            ############.##", vMtlyTotal)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "sPrintDailyInt", g_modName)
+            Throw LANVOVEXError(ex, "sPrintDailyInt", g_modName)
         Finally
             vXDt = Nothing
         End Try
@@ -397,7 +397,7 @@ Public Class bOCCOBCIntAppl : Inherits BusinessCommon
             If Not PrErr Then PrintLine(FileNo, FmtStr)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PrintFile", g_modName)
+            Throw LANVOVEXError(ex, "PrintFile", g_modName)
 
         Finally
 
@@ -606,7 +606,7 @@ Public Class bOCCOBCIntAppl : Inherits BusinessCommon
 ExitSub:
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PrintInFormat", g_modName)
+            Throw LANVOVEXError(ex, "PrintInFormat", g_modName)
 
         Finally
             ch = Nothing
@@ -627,7 +627,7 @@ ExitSub:
             NumFmt = Right(Space(ln) & AmtStr, ln)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "NumFmt", g_modName)
+            Throw LANVOVEXError(ex, "NumFmt", g_modName)
 
         End Try
     End Function
@@ -653,7 +653,7 @@ ExitSub:
             NumFmtC = Right(Space(ln) & AmtStr, ln)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "NumFmtC", g_modName)
+            Throw LANVOVEXError(ex, "NumFmtC", g_modName)
         End Try
     End Function
 
@@ -714,7 +714,7 @@ ExitSub:
             fTotalIntForPrd = vMtlyTotal
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "fTotalIntForPrd", g_modName)
+            Throw LANVOVEXError(ex, "fTotalIntForPrd", g_modName)
         End Try
     End Function
 
@@ -815,7 +815,7 @@ ExitSub:
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "DailyInterestCalc", g_modName)
+            Throw LANVOVEXError(ex, "DailyInterestCalc", g_modName)
         End Try
     End Function
 
@@ -878,7 +878,7 @@ ExitSub:
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ODMtlyQtlyIntCal", g_modName)
+            Throw LANVOVEXError(ex, "ODMtlyQtlyIntCal", g_modName)
 
         Finally
             BParameters = Nothing
@@ -925,7 +925,7 @@ ExitSub:
             rsOBC = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fYearBeginReverse", g_modName)
+            Throw LANVOVEXError(ex, "fYearBeginReverse", g_modName)
 
         Finally
             bOCCOBCInt = Nothing
@@ -990,7 +990,7 @@ ExitSub:
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PostIntAcEntry", g_modName)
+            Throw LANVOVEXError(ex, "PostIntAcEntry", g_modName)
 
         Finally
             bBillsCtrl = Nothing
@@ -1039,7 +1039,7 @@ ExitSub:
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateIntApplDtAmt", g_modName)
+            Throw LANVOVEXError(ex, "UpdateIntApplDtAmt", g_modName)
         End Try
 
     End Function
@@ -1051,7 +1051,7 @@ ExitSub:
         Try
             Return fIntRecbleForUpFrontBills(pBrCode, pAcNo, pBillType, pBaseType, pIntReserve)
         Catch ex As Exception
-            Throw VSTLError(ex, "fIntRecbleForUpFrontBills", g_modName)
+            Throw LANVOVEXError(ex, "fIntRecbleForUpFrontBills", g_modName)
         End Try
     End Function
 
@@ -1110,7 +1110,7 @@ ExitSub:
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fIntRecbleForUpFrontBills", g_modName)
+            Throw LANVOVEXError(ex, "fIntRecbleForUpFrontBills", g_modName)
 
         Finally
             dailyTrans = Nothing

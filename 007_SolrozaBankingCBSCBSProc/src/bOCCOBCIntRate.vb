@@ -203,7 +203,7 @@ Public Class bOCCOBCIntRate
             ' DBNull because it does not pass IsDate.
             AuthoDate = IIf(IsDBNull(rsMain.Rows(0).Item("AuthoDate")), "", rsMain.Rows(0).Item("AuthoDate"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -243,7 +243,7 @@ Public Class bOCCOBCIntRate
             dr("AuthoNode") = IIf(AuthoNode = 0, DBNull.Value, AuthoNode)
             dr("EntryNode") = IIf(EntryNode = 0, DBNull.Value, EntryNode)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
     Public Sub SaveAll()
@@ -267,7 +267,7 @@ Public Class bOCCOBCIntRate
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             DAL = Nothing
         End Try
@@ -288,7 +288,7 @@ Public Class bOCCOBCIntRate
                 GetRecordOnAuto = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordOnAuto", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordOnAuto", g_modName)
         Finally
             DAL = Nothing
         End Try
@@ -316,7 +316,7 @@ Public Class bOCCOBCIntRate
             FillRs()
             InsertUpdateRecord = DAL.InsertUpdateRecord(rsMain)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             DAL = Nothing
         End Try
@@ -358,7 +358,7 @@ Public Class bOCCOBCIntRate
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
         Finally
             rsTemp = Nothing
             DAL = Nothing
@@ -389,7 +389,7 @@ Public Class bOCCOBCIntRate
 
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "fAuthoReject ", g_modName)
+            Throw LANVOVEXError(ex, "fAuthoReject ", g_modName)
         End Try
 
     End Function

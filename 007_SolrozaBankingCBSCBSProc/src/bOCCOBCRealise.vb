@@ -32,7 +32,7 @@ Public Class bOCCOBCRealise
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "fMarkAsRealised", g_modName)
+            Throw LANVOVEXError(ex, "fMarkAsRealised", g_modName)
         Finally
             DAL = Nothing
         End Try
@@ -43,7 +43,7 @@ Public Class bOCCOBCRealise
             DAL = New dOCCOBCReceive
             fGetListForRealisation = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "fMarkAsRealised", g_modName)
+            Throw LANVOVEXError(ex, "fMarkAsRealised", g_modName)
         Finally
             DAL = Nothing
         End Try
@@ -63,7 +63,7 @@ Public Class bOCCOBCRealise
                 Next vLen
             Next vIndex
         Catch ex As Exception
-            Throw VSTLError(ex, "fReceiveListForRealize", g_modName)
+            Throw LANVOVEXError(ex, "fReceiveListForRealize", g_modName)
         Finally
             vData = Nothing
             vNew = Nothing

@@ -68,7 +68,7 @@ Public Class bOCCOBCRecDtlCol
                 Item = mcolOCCOBCRec(Index)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, cMethodName, g_modName)
+            Throw LANVOVEXError(ex, cMethodName, g_modName)
         End Try
     End Function
 
@@ -82,7 +82,7 @@ Public Class bOCCOBCRecDtlCol
             mcolOCCOBCRec.Remove(Index)
             Delete = True
         Catch ex As Exception
-            Throw VSTLError(ex, cMethodName, g_modName)
+            Throw LANVOVEXError(ex, cMethodName, g_modName)
         End Try
     End Function
 
@@ -121,7 +121,7 @@ Public Class bOCCOBCRecDtlCol
             End With
             Add = True
         Catch ex As Exception
-            Throw VSTLError(ex, cMethodName, g_modName)
+            Throw LANVOVEXError(ex, cMethodName, g_modName)
         End Try
     End Function
 
@@ -145,7 +145,7 @@ Public Class bOCCOBCRecDtlCol
             FillCollection(dt)
             GetRecords = True
         Catch ex As Exception
-            Throw VSTLError(ex, cMethodName, g_modName)
+            Throw LANVOVEXError(ex, cMethodName, g_modName)
         Finally
             Idt = Nothing
         End Try
@@ -175,7 +175,7 @@ Public Class bOCCOBCRecDtlCol
 
             Exit Sub
         Catch ex As Exception
-            Throw VSTLError(ex, cMethodName, g_modName)
+            Throw LANVOVEXError(ex, cMethodName, g_modName)
         End Try
     End Sub
 
@@ -193,7 +193,7 @@ Public Class bOCCOBCRecDtlCol
                 Next
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, cMethodName, g_modName)
+            Throw LANVOVEXError(ex, cMethodName, g_modName)
         End Try
     End Sub
 

@@ -104,7 +104,7 @@ Partial Public Class bOCCOBCReceive
                 dr("status") = CShort(9)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
     Public mBranchMaster As New bBranchMaster
@@ -137,7 +137,7 @@ Partial Public Class bOCCOBCReceive
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -151,7 +151,7 @@ Partial Public Class bOCCOBCReceive
                 Return objData.GetList(pBranchCode, pFilterBatch)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -293,7 +293,7 @@ Partial Public Class bOCCOBCReceive
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 

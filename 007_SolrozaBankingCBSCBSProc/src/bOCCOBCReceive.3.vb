@@ -167,7 +167,7 @@ Partial Public Class bOCCOBCReceive
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
         End Try
 
         Return lValid
@@ -185,7 +185,7 @@ Partial Public Class bOCCOBCReceive
             Return lretval
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fIsValidClearingBranch ", g_modName)
+            Throw LANVOVEXError(ex, "fIsValidClearingBranch ", g_modName)
         Finally
             vclr = Nothing
         End Try
@@ -203,7 +203,7 @@ Partial Public Class bOCCOBCReceive
             Return lretval
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fIsValidClearingBank", g_modName)
+            Throw LANVOVEXError(ex, "fIsValidClearingBank", g_modName)
         Finally
             obj = Nothing
         End Try
@@ -223,7 +223,7 @@ Partial Public Class bOCCOBCReceive
             Return lretval
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fIsValidBranch ", g_modName)
+            Throw LANVOVEXError(ex, "fIsValidBranch ", g_modName)
         Finally
             obj = Nothing
         End Try
@@ -307,7 +307,7 @@ Partial Public Class bOCCOBCReceive
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fIsBillValidForReceipt", g_modName)
+            Throw LANVOVEXError(ex, "fIsBillValidForReceipt", g_modName)
         Finally
             objBillsControl = Nothing
             vBills = Nothing
@@ -352,7 +352,7 @@ Partial Public Class bOCCOBCReceive
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fIsSchInCtrl", g_modName)
+            Throw LANVOVEXError(ex, "fIsSchInCtrl", g_modName)
         Finally
             objBillsControl = Nothing
             objBillsControlBranch = Nothing
@@ -469,7 +469,7 @@ Partial Public Class bOCCOBCReceive
             Loop
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fPstAcEntries", g_modName)
+            Throw LANVOVEXError(ex, "fPstAcEntries", g_modName)
         Finally
             vColRecBatch = Nothing
             objBillsCommon = Nothing
@@ -550,7 +550,7 @@ Partial Public Class bOCCOBCReceive
             Loop
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fPstAcEntries", g_modName)
+            Throw LANVOVEXError(ex, "fPstAcEntries", g_modName)
         Finally
             vColRecBatch = Nothing
             objBillsCommon = Nothing

@@ -461,7 +461,7 @@ Partial Public Class bOCCOBCReceive
             lvLekageCount = lvLekageCount + 1
         Catch exp As Exception
             ' Any exception is rethrown wrapped, so no Boolean is returned in that case.
-            Throw VSTLError(exp, "fPstAcEntries", g_modName)
+            Throw LANVOVEXError(exp, "fPstAcEntries", g_modName)
         Finally
             ' The Finally block also runs after Exit Try, so references are cleared on every path.
             lvOccObcData = Nothing : lvOccObcPayData = Nothing : lvTempStr = Nothing : lvBillCtrl = Nothing : lvBillCtrlBranch = Nothing : lvBillGenCtrl = Nothing

@@ -31,7 +31,7 @@ Partial Public Class bOCCOBCReceive
                 Return .InsertUpdateRecord(DataUpdateEnum.Insert)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "AddRecToPendingCharges", g_modName)
+            Throw LANVOVEXError(ex, "AddRecToPendingCharges", g_modName)
         End Try
     End Function
 
@@ -135,7 +135,7 @@ Partial Public Class bOCCOBCReceive
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "fPostAcEntriesForDDclr", g_modName)
+            Throw LANVOVEXError(ex, "fPostAcEntriesForDDclr", g_modName)
 
         Finally
             bAccountsObj = Nothing
@@ -183,7 +183,7 @@ Partial Public Class bOCCOBCReceive
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "fIsValidForRealise ", g_modName)
+            Throw LANVOVEXError(ex, "fIsValidForRealise ", g_modName)
         Finally
             dOCCOBCReceiveObj = Nothing
             bBranchMasterObj = Nothing

@@ -305,7 +305,7 @@ Partial Public Class bOCCOBCReceive
             End If
         Catch ex As Exception
             ' Wraps the exception with the method and module name before rethrowing.
-            Throw VSTLError(ex, "fMarkOCCOBCRecAuthorised", g_modName)
+            Throw LANVOVEXError(ex, "fMarkOCCOBCRecAuthorised", g_modName)
         Finally
             locc = Nothing
             lobc = Nothing

@@ -84,7 +84,7 @@ Partial Public Class bOCCOBCReceive
             Next vIndex
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fMarkOCCOBCRecRevoke", g_modName)
+            Throw LANVOVEXError(ex, "fMarkOCCOBCRecRevoke", g_modName)
         Finally
             vBOCC = Nothing
             vBOBC = Nothing
@@ -100,7 +100,7 @@ Partial Public Class bOCCOBCReceive
         Try
             fGetIndividulaRec = ""
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetIndividulaRec", g_modName)
+            Throw LANVOVEXError(ex, "fGetIndividulaRec", g_modName)
         Finally
             vRecData = Nothing
         End Try
@@ -194,7 +194,7 @@ Partial Public Class bOCCOBCReceive
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fValidateBatchBillNos ", g_modName)
+            Throw LANVOVEXError(ex, "fValidateBatchBillNos ", g_modName)
         Finally
             vBOCC = Nothing
             vBOBC = Nothing
@@ -219,7 +219,7 @@ Partial Public Class bOCCOBCReceive
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fClearCol ", g_modName)
+            Throw LANVOVEXError(ex, "fClearCol ", g_modName)
 
         End Try
     End Function
@@ -233,7 +233,7 @@ Partial Public Class bOCCOBCReceive
             vColl = New dBillsControl
             fGetBillTypeForBillsReceive = vColl.fGetBillTypeForBillsReceive
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetBillTypeForBillsReceive", g_modName)
+            Throw LANVOVEXError(ex, "fGetBillTypeForBillsReceive", g_modName)
         Finally
             vColl = Nothing
         End Try
@@ -247,7 +247,7 @@ Partial Public Class bOCCOBCReceive
             fAddInOCCRecTable = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fAddInOCCRecTable", g_modName)
+            Throw LANVOVEXError(ex, "fAddInOCCRecTable", g_modName)
         End Try
 
     End Function

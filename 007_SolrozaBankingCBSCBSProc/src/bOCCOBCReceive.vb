@@ -13,7 +13,7 @@ Partial Public Class bOCCOBCReceive
 
 
 	''' <summary>
-	''' Passed to VSTLError so errors raised in this class carry the module name.
+	''' Passed to LANVOVEXError so errors raised in this class carry the module name.
 	''' </summary>
 	Private Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bOCCOBCReceive" 
 
@@ -600,7 +600,7 @@ Partial Public Class bOCCOBCReceive
                ' The error is wrapped with the function and module name and rethrown. Properties
                ' set before the failing line keep their new values. A failed load can therefore
                ' leave the object holding a mix of old and new data.
-               Throw VSTLError(ex, cFnName, g_modName)
+               Throw LANVOVEXError(ex, cFnName, g_modName)
            End Try
        End Sub
 

@@ -61,7 +61,7 @@ Public Class bOLTASBranchScroll
             ScrollAlpha = IIf(IsDBNull(rsMain.Rows.Item(0).Item("ScrollAlpha")), "", rsMain.Rows.Item(0).Item("ScrollAlpha"))
             ScrollNo = IIf(IsDBNull(rsMain.Rows.Item(0).Item("ScrollNo")), 0, rsMain.Rows.Item(0).Item("ScrollNo"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -76,7 +76,7 @@ Public Class bOLTASBranchScroll
             dr.Item("ScrollAlpha") = IIf(ScrollAlpha = "", DBNull.Value, ScrollAlpha)
             dr.Item("ScrollNo") = IIf(ScrollNo = 0, DBNull.Value, ScrollNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -92,7 +92,7 @@ Public Class bOLTASBranchScroll
             FillProperties()
             GetRecord = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             R = Nothing
         End Try
@@ -123,7 +123,7 @@ Public Class bOLTASBranchScroll
 
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             R = Nothing
         End Try

@@ -78,7 +78,7 @@ Public Class bOLTASMinorHead
             LangId = IIf(IsDBNull(rsMain.Rows(0).Item("LangId")), "", rsMain.Rows(0).Item("LangId"))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
     Private Sub FillRs()
@@ -101,7 +101,7 @@ Public Class bOLTASMinorHead
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
     ''' <summary>
@@ -119,7 +119,7 @@ Public Class bOLTASMinorHead
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             dOLTASMinorHead = Nothing
 
@@ -131,7 +131,7 @@ Public Class bOLTASMinorHead
             dOLTASMinorHead = New dOLTASMinorHead
             Return dOLTASMinorHead.AutoNo()
         Catch ex As Exception
-            Throw VSTLError(ex, "AutoNo", g_modName)
+            Throw LANVOVEXError(ex, "AutoNo", g_modName)
         Finally
             dOLTASMinorHead = Nothing
         End Try
@@ -163,7 +163,7 @@ Public Class bOLTASMinorHead
             InsertUpdateRecord = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             dOLTASMinorHead = Nothing
         End Try
@@ -207,7 +207,7 @@ Public Class bOLTASMinorHead
             prstAudit = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", g_modName)
+            Throw LANVOVEXError(ex, "RecordChanges", g_modName)
         End Try
     End Sub
     ''' <summary>
@@ -227,7 +227,7 @@ Public Class bOLTASMinorHead
                 Return Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         Finally
             dOLTASMinorHead = Nothing
             rstemp = Nothing

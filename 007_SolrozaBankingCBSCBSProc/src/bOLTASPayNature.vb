@@ -66,7 +66,7 @@ Public Class bOLTASPayNature
             LangId = IIf(IsDBNull(rsMain.Rows(0).Item("LangId")), "", rsMain.Rows(0).Item("LangId"))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
     Private Sub FillRs()
@@ -87,7 +87,7 @@ Public Class bOLTASPayNature
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
     ''' <summary>
@@ -104,7 +104,7 @@ Public Class bOLTASPayNature
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             dOLTASPayNature = Nothing
 
@@ -116,7 +116,7 @@ Public Class bOLTASPayNature
             dOLTASPayNature = New dOLTASPayNature
             Return dOLTASPayNature.AutoNo()
         Catch ex As Exception
-            Throw VSTLError(ex, "AutoNo", g_modName)
+            Throw LANVOVEXError(ex, "AutoNo", g_modName)
         Finally
             dOLTASPayNature = Nothing
         End Try
@@ -147,7 +147,7 @@ Public Class bOLTASPayNature
             InsertUpdateRecord = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             dOLTASPayNature = Nothing
         End Try
@@ -184,7 +184,7 @@ Public Class bOLTASPayNature
             prstAudit = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", g_modName)
+            Throw LANVOVEXError(ex, "RecordChanges", g_modName)
         End Try
     End Sub
     ''' <summary>
@@ -203,7 +203,7 @@ Public Class bOLTASPayNature
                 Return Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         Finally
             dOLTASPayNature = Nothing
             rstemp = Nothing

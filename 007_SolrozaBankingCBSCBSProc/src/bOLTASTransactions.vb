@@ -341,7 +341,7 @@ Public Class bOLTASTransactions
             EntryNode = IIf(IsDBNull(rsMain.Rows(0).Item("EntryNode").Value), 0, rsMain.Rows(0).Item("EntryNode").Value)
             AuthorisationNode = IIf(IsDBNull(rsMain.Rows(0).Item("AuthorisationNode").Value), 0, rsMain.Rows(0).Item("AuthorisationNode").Value)
         Catch Ex
-            Throw VSTLError(Ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(Ex, "FillProperties", g_modName)
         End Try
     End Sub
     ''' <summary>
@@ -388,7 +388,7 @@ Public Class bOLTASTransactions
             dr.Item("EntryNode").Value = IIf(EntryNode = 0, DBNull.Value, EntryNode)
             dr.Item("AuthorisationNode").Value = IIf(AuthorisationNode = 0, DBNull.Value, AuthorisationNode)
         Catch Ex
-            Throw VSTLError(Ex, "FillRs", g_modName)
+            Throw LANVOVEXError(Ex, "FillRs", g_modName)
         End Try
     End Sub
     ''' <summary>
@@ -415,7 +415,7 @@ Public Class bOLTASTransactions
 
             Exit Function
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(Ex, "GetRecord", g_modName)
         Finally
             db = Nothing
         End Try
@@ -445,7 +445,7 @@ Public Class bOLTASTransactions
             End If
 
             ' In edit mode rsMain must already hold the row loaded by GetRecord. If the table is
-            ' empty, Rows(0) throws and the error is wrapped by VSTLError.
+            ' empty, Rows(0) throws and the error is wrapped by LANVOVEXError.
             FillRs()
 
             ' The outcome of the save is decided by the data layer. Nothing else is done here on
@@ -458,7 +458,7 @@ Public Class bOLTASTransactions
         Catch Ex As Exception
             ' Errors are rethrown wrapped with the method and module name. A failed save therefore
             ' raises an error and does not just return False.
-            Throw VSTLError(Ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(Ex, "InsertUpdateRecord", g_modName)
         Finally
             db = Nothing
         End Try

@@ -380,7 +380,7 @@ Public Class bOLTASTrn
     ''' Copies row 0 of rsMain into the properties, mapping each null to 0 or "", except
     ''' TrnDate, which keeps DBNull.Value. The table must have at least one row or Rows(0)
     ''' throws. Values are converted implicitly to the property types, so a stored value outside
-    ''' the Int16 range, such as in ChallanNo, throws and is rethrown through VSTLError.
+    ''' the Int16 range, such as in ChallanNo, throws and is rethrown through LANVOVEXError.
     ''' </summary>
     Private Sub FillProperties()
         Dim rsTemp As DataTable
@@ -428,7 +428,7 @@ Public Class bOLTASTrn
 
         Catch ex As Exception
             ' Failures are rethrown wrapped with the method name and module label.
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -483,7 +483,7 @@ Public Class bOLTASTrn
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
 
         End Try
 
@@ -509,7 +509,7 @@ Public Class bOLTASTrn
             db = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
 
         End Try
 
@@ -552,7 +552,7 @@ Public Class bOLTASTrn
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
 
         End Try
 
@@ -580,7 +580,7 @@ Public Class bOLTASTrn
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOLTASBrScrlNo ", g_modName)
+            Throw LANVOVEXError(ex, "GetOLTASBrScrlNo ", g_modName)
         Finally
             balgovsubHead = Nothing
         End Try
@@ -605,7 +605,7 @@ Public Class bOLTASTrn
             db = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByDailyAuto", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordByDailyAuto", g_modName)
 
         End Try
 

@@ -50,7 +50,7 @@ Public Class bOffLineTransactions
                 End If
             Next
         Catch ex As Exception
-            Throw VSTLError(ex, "PostOffLineTransactions", g_modName)
+            Throw LANVOVEXError(ex, "PostOffLineTransactions", g_modName)
         Finally
             objTrans = Nothing
             objDailyTrans = Nothing

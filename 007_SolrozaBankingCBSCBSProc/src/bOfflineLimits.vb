@@ -105,7 +105,7 @@ Public Class bOfflineLimits
             Supervisor = IIf(IsDBNull(rsMain.Rows(0)("Supervisor")), 0, rsMain.Rows(0)("Supervisor"))
             Authorised = IIf(IsDBNull(rsMain.Rows(0)("Authorised")), 0, rsMain.Rows(0)("Authorised"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
     ''' <summary>
@@ -124,7 +124,7 @@ Public Class bOfflineLimits
             dr("Supervisor") = IIf(Supervisor = 0, DBNull.Value, Supervisor)
             dr("Authorised") = Authorised
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
     ''' <summary>
@@ -143,7 +143,7 @@ Public Class bOfflineLimits
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             rsMain = Nothing
         End Try
@@ -165,7 +165,7 @@ Public Class bOfflineLimits
             FillRs()
             InsertUpdateRecord = rsMain.InsertUpdateRecord(Me.rsMain)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             rsMain = Nothing
         End Try
@@ -258,7 +258,7 @@ Public Class bOfflineLimits
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", g_modName)
+            Throw LANVOVEXError(ex, "RecordChanges", g_modName)
         End Try
     End Sub
 

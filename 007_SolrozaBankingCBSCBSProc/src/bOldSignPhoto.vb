@@ -172,7 +172,7 @@ Public Class bOldSignPhoto
             If IsNothing(rsMain) OrElse rsMain.Rows.Count = 0 Then Exit Sub
             FillProperties(rsMain.Rows(0))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -201,7 +201,7 @@ Public Class bOldSignPhoto
             If dr.IsNull("AuthoNode") Then mvarAuthoNode = 0 Else mvarAuthoNode = CInt(dr.Item("AuthoNode"))
             If dr.IsNull("EmpCode") Then mvarEmpCode = "" Else mvarEmpCode = dr.Item("EmpCode").ToString
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -210,7 +210,7 @@ Public Class bOldSignPhoto
             If IsNothing(rsMain) OrElse rsMain.Rows.Count = 0 Then Exit Sub
             FillRs(rsMain.Rows(0))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -240,7 +240,7 @@ Public Class bOldSignPhoto
             If mvarAuthoNode <= 0 Then dr.Item("AuthoNode") = DBNull.Value Else dr.Item("AuthoNode") = mvarAuthoNode
             If IsNothing(mvarEmpCode) OrElse mvarEmpCode.Trim.Length = 0 Then dr.Item("EmpCode") = DBNull.Value Else dr.Item("EmpCode") = mvarEmpCode.Trim
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -259,7 +259,7 @@ Public Class bOldSignPhoto
             FillProperties()
             GetRecord = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -281,7 +281,7 @@ Public Class bOldSignPhoto
             FillRs()
             Return objData.InsertUpdateRecord(rsMain)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -294,7 +294,7 @@ Public Class bOldSignPhoto
         Try
             RetTable = objData.GetListByCustNo(pCustNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByCustNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetListByCustNo", gModuleName)
         End Try
         Return RetTable
     End Function
@@ -304,7 +304,7 @@ Public Class bOldSignPhoto
         Try
             RetTable = objData.GetListByAcNoSignNo(pAcNo, pSignatoryNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByAcNoSignNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetListByAcNoSignNo", gModuleName)
         End Try
         Return RetTable
     End Function
@@ -313,7 +313,7 @@ Public Class bOldSignPhoto
         Try
             RetTable = objData.GetListByUserID(pUserID)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByUserID", gModuleName)
+            Throw LANVOVEXError(ex, "GetListByUserID", gModuleName)
         End Try
         Return RetTable
     End Function
@@ -323,7 +323,7 @@ Public Class bOldSignPhoto
         Try
             RetTable = objData.GetListByAcNoEmpCode(pAcNo, pEmpCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByAcNoEmpCode", gModuleName)
+            Throw LANVOVEXError(ex, "GetListByAcNoEmpCode", gModuleName)
         End Try
         Return RetTable
     End Function

@@ -3,7 +3,7 @@ Option Explicit On
 Imports System.Data.SqlClient
 Imports Solroza.Banking.CBS.Enums.EnumClass
 Imports iCBSBusiness.businessHelper
-Imports iCBSBusiness.BusinessCommon
+Imports Solroza.Banking.CBS.CBSProc.BusinessCommon
 
 ''' <summary>
 ''' Holds one operation mode record. The table from the last GetRecord stays in rsMain, and
@@ -80,7 +80,7 @@ Public Class bOperationMode
     Private Sub FillProperties()
         Try
             ' CShort throws on values outside -32768 to 32767, and the error is rethrown through
-            ' VSTLError.
+            ' LANVOVEXError.
             Code = CShort(IIf(IsDBNull(rsMain.Rows(0).Item("code")), 0, rsMain.Rows(0).Item("code")))
             Descr = CStr(IIf(IsDBNull(rsMain.Rows(0).Item("descr")), "", rsMain.Rows(0).Item("descr")))
             LowerAge = CShort(IIf(IsDBNull(rsMain.Rows(0).Item("LowerAge")), 0, rsMain.Rows(0).Item("LowerAge")))
@@ -88,7 +88,7 @@ Public Class bOperationMode
             Joint = CShort(IIf(IsDBNull(rsMain.Rows(0).Item("Joint")), 0, rsMain.Rows(0).Item("Joint")))
             Minor = CShort(IIf(IsDBNull(rsMain.Rows(0).Item("Minor")), 0, rsMain.Rows(0).Item("Minor")))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -106,7 +106,7 @@ Public Class bOperationMode
             dr.Item("Joint") = IIf(Joint = 0, DBNull.Value, Joint)
             dr.Item("Minor") = IIf(Minor = 0, DBNull.Value, Minor)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -124,7 +124,7 @@ Public Class bOperationMode
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             objOperationMode = Nothing
         End Try
@@ -150,7 +150,7 @@ Public Class bOperationMode
 
             Return InsertUpdateRecordRet
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             objOperationMode = Nothing
         End Try
@@ -159,12 +159,12 @@ Public Class bOperationMode
     Public Function GetJointList() As DataTable
         Dim objOperationMode As Solroza.Banking.CBS.CBSData.dOperationMode
         Try
-            ' Passes the data-layer list through unchanged. Any error is wrapped by VSTLError with
+            ' Passes the data-layer list through unchanged. Any error is wrapped by LANVOVEXError with
             ' the method name.
             objOperationMode = New Solroza.Banking.CBS.CBSData.dOperationMode
             Return objOperationMode.GetJointList
         Catch ex As Exception
-            Throw VSTLError(ex, "GetJointList", g_modName)
+            Throw LANVOVEXError(ex, "GetJointList", g_modName)
         Finally
             objOperationMode = Nothing
         End Try
@@ -177,7 +177,7 @@ Public Class bOperationMode
             objOperationMode = New Solroza.Banking.CBS.CBSData.dOperationMode
             Return objOperationMode.GetMinorList
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMinorList", g_modName)
+            Throw LANVOVEXError(ex, "GetMinorList", g_modName)
         Finally
             objOperationMode = Nothing
         End Try

@@ -3,7 +3,7 @@ Option Explicit On
 Imports System.Data.SqlClient
 Imports Solroza.Banking.CBS.Enums.EnumClass
 Imports iCBSBusiness.businessHelper
-Imports iCBSBusiness.BusinessCommon
+Imports Solroza.Banking.CBS.CBSProc.BusinessCommon
 
 ''' <summary>
 ''' Holds one menu option with its rights and its branch and offline flags. rsMain keeps the table
@@ -150,7 +150,7 @@ Public Class bOptionList
             ' Only row 0 is read, and callers check Rows.Count first. Null numbers load as 0 and
             ' null strings as empty. Code and ProgId use CInt. The other numeric columns use
             ' CShort, which throws on values outside -32768 to 32767, and the error is rethrown
-            ' through VSTLError.
+            ' through LANVOVEXError.
             Code = CInt(IIf(IsDBNull(rsMain.Rows(0).Item("Code")), 0, rsMain.Rows(0).Item("Code")))
             FunctionName = CStr(IIf(IsDBNull(rsMain.Rows(0).Item("FunctionName")), "", rsMain.Rows(0).Item("FunctionName")))
             MenuID = CShort(IIf(IsDBNull(rsMain.Rows(0).Item("MenuID")), 0, rsMain.Rows(0).Item("MenuID")))
@@ -164,7 +164,7 @@ Public Class bOptionList
             AllowOfflineDefault = CShort(IIf(IsDBNull(rsMain.Rows(0).Item("AllowOfflineDefault")), 0, rsMain.Rows(0).Item("AllowOfflineDefault")))
             AllowOffiline = CShort(IIf(IsDBNull(rsMain.Rows(0).Item("AllowOffiline")), 0, rsMain.Rows(0).Item("AllowOffiline")))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -194,7 +194,7 @@ Public Class bOptionList
             dr.Item("AllowOfflineDefault") = IIf(AllowOfflineDefault = 0, DBNull.Value, AllowOfflineDefault)
             dr.Item("AllowOffiline") = IIf(AllowOffiline = 0, DBNull.Value, AllowOffiline)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -214,7 +214,7 @@ Public Class bOptionList
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             ' Each call creates its own data-layer object. The reference is dropped in Finally
             ' whether or not the call succeeded.
@@ -238,7 +238,7 @@ Public Class bOptionList
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByProgID", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordByProgID", g_modName)
         Finally
             objOptionList = Nothing
         End Try
@@ -271,7 +271,7 @@ Public Class bOptionList
 
             Return InsertUpdateRecordRet
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             objOptionList = Nothing
         End Try

@@ -75,7 +75,7 @@ Public Class bOrganizationMaster
                 GetRecord = True
             End If
         Catch e As Exception
-            Throw VSTLError(e, "GetRecord", gModuleName)
+            Throw LANVOVEXError(e, "GetRecord", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -87,7 +87,7 @@ Public Class bOrganizationMaster
             objData = New Solroza.Banking.CBS.CBSData.dOrganizationMaster
             GetNextOrgCode = objData.GetNextOrgCode()
         Catch e As Exception
-            Throw VSTLError(e, "GetRecord", gModuleName)
+            Throw LANVOVEXError(e, "GetRecord", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -116,7 +116,7 @@ Public Class bOrganizationMaster
             InsertUpdateRecord = objData.InsertUpdateRecord(rsMain)
             objData = Nothing
         Catch e As Exception
-            Throw VSTLError(e, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(e, "InsertUpdateRecord", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -127,7 +127,7 @@ Public Class bOrganizationMaster
             objData = New Solroza.Banking.CBS.CBSData.dOrganizationMaster
             GetList = objData.GetList()
         Catch e As Exception
-            Throw VSTLError(e, "GetList", gModuleName)
+            Throw LANVOVEXError(e, "GetList", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -139,7 +139,7 @@ Public Class bOrganizationMaster
             objData = New Solroza.Banking.CBS.CBSData.dOrganizationMaster
             GetOrganizationFromDepartment = objData.GetOrganizationFromDepartment(Type, DeptCode)
         Catch e As Exception
-            Throw VSTLError(e, "GetOrganizationFromDepartment", gModuleName)
+            Throw LANVOVEXError(e, "GetOrganizationFromDepartment", gModuleName)
         Finally
             objData = Nothing
         End Try

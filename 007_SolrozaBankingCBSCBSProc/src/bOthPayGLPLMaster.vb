@@ -212,7 +212,7 @@ Public Class bOthPayGLPLMaster
             AuthoriseNode = CInt(IIf(IsDBNull(rsMain.Rows(0)("AuthoriseNode")) = True, 0, rsMain.Rows(0)("AuthoriseNode")))
             Status = CInt(IIf(IsDBNull(rsMain.Rows(0)("Status")) = True, 0, rsMain.Rows(0)("Status")))
         Catch exc As Exception
-            Throw VSTLError(exc, "FillProperties", g_modName)
+            Throw LANVOVEXError(exc, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -240,7 +240,7 @@ Public Class bOthPayGLPLMaster
             dr("AuthoriseNode") = IIf(AuthoriseNode = 0, System.DBNull.Value, AuthoriseNode)
             dr("Status") = IIf(Status = 0, System.DBNull.Value, Status)
         Catch exc As Exception
-            Throw VSTLError(exc, "FillRs", g_modName)
+            Throw LANVOVEXError(exc, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -249,7 +249,7 @@ Public Class bOthPayGLPLMaster
 
 
         Catch exc As Exception
-            Throw VSTLError(exc, "SaveAll", g_modName)
+            Throw LANVOVEXError(exc, "SaveAll", g_modName)
         End Try
     End Sub
 
@@ -279,7 +279,7 @@ Public Class bOthPayGLPLMaster
             End If
 
         Catch exc As Exception
-            Throw VSTLError(exc, "GetRecord", g_modName)
+            Throw LANVOVEXError(exc, "GetRecord", g_modName)
         Finally
             cDataAccess = Nothing
             oPattern = Nothing
@@ -295,7 +295,7 @@ Public Class bOthPayGLPLMaster
             dt = cDataAccess.GetListForReport()
             GetListForReport = dt
         Catch exc As Exception
-            Throw VSTLError(exc, "GetListForReport", g_modName)
+            Throw LANVOVEXError(exc, "GetListForReport", g_modName)
         Finally
             cDataAccess = Nothing
             dt = Nothing
@@ -311,7 +311,7 @@ Public Class bOthPayGLPLMaster
             dt = cDataAccess.GetListOfAc()
             GetListOfAc = dt
         Catch exc As Exception
-            Throw VSTLError(exc, "GetListOfAc", g_modName)
+            Throw LANVOVEXError(exc, "GetListOfAc", g_modName)
         Finally
             cDataAccess = Nothing
             dt = Nothing
@@ -381,7 +381,7 @@ Public Class bOthPayGLPLMaster
             End If
             cDataAccess = Nothing
         Catch exc As Exception
-            Throw VSTLError(exc, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(exc, "InsertUpdateRecord", g_modName)
         Finally
             cDataAccess = Nothing
         End Try
@@ -423,7 +423,7 @@ Public Class bOthPayGLPLMaster
 
             PassReject = bSucceed
         Catch exc As Exception
-            Throw VSTLError(exc, "PassReject", g_modName)
+            Throw LANVOVEXError(exc, "PassReject", g_modName)
         End Try
     End Function
 
@@ -507,7 +507,7 @@ Public Class bOthPayGLPLMaster
 
 
         Catch exc As Exception
-            Throw VSTLError(exc, "IsValid", g_modName)
+            Throw LANVOVEXError(exc, "IsValid", g_modName)
         Finally
             objAcs = Nothing
             mobjOth = Nothing
@@ -519,7 +519,7 @@ Public Class bOthPayGLPLMaster
     ''' <summary>
     ''' Works out the tax deducted at source for pAmount, using the tax pattern valid on
     ''' pWorkingDate. A stored record for pGLPLAcNo is expected; with none, Rows(0) throws and the
-    ''' error is rethrown through VSTLError.
+    ''' error is rethrown through LANVOVEXError.
     ''' </summary>
     Public Function GetTDSAmount(ByVal pGLPLAcNo As Double, ByVal pAmount As Decimal, ByVal pWorkingDate As Object, ByRef pRetTDSAmount As Decimal) As Boolean
         Dim mobjOthPay As bOthPayTaxPattern
@@ -561,7 +561,7 @@ Public Class bOthPayGLPLMaster
                 pRetTDSAmount = 0
             End If
         Catch exc As Exception
-            Throw VSTLError(exc, "GetTDSAmount", g_modName)
+            Throw LANVOVEXError(exc, "GetTDSAmount", g_modName)
         Finally
             cDataAccess = Nothing
             mobjOthPay = Nothing
@@ -577,7 +577,7 @@ Public Class bOthPayGLPLMaster
             cDataAccess = New dOthPayGLPLMaster
             GetListForOthPattern = cDataAccess.GetListForOthPattern()
         Catch exc As Exception
-            Throw VSTLError(exc, "GetListForOthPattern", g_modName)
+            Throw LANVOVEXError(exc, "GetListForOthPattern", g_modName)
         End Try
     End Function
 
@@ -677,7 +677,7 @@ Public Class bOthPayGLPLMaster
             End If
             dttable = Nothing
         Catch exc As Exception
-            Throw VSTLError(exc, "RecordChanges", g_modName)
+            Throw LANVOVEXError(exc, "RecordChanges", g_modName)
         End Try
 
     End Sub

@@ -195,7 +195,7 @@ Public Class bOthPayTaxPattern
             EntryNode = IIf(IsDBNull(rsMain.Rows(0).Item("EntryNode")), 0, rsMain.Rows(0).Item("EntryNode"))
             AuthoriseNode = IIf(IsDBNull(rsMain.Rows(0).Item("AuthoriseNode")), 0, rsMain.Rows(0).Item("AuthoriseNode"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
 
         End Try
     End Sub
@@ -220,7 +220,7 @@ Public Class bOthPayTaxPattern
             dr("EntryNode") = IIf(EntryNode = 0, DBNull.Value, EntryNode)
             dr("AuthoriseNode") = IIf(AuthoriseNode = 0, DBNull.Value, AuthoriseNode)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -243,7 +243,7 @@ Public Class bOthPayTaxPattern
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -288,7 +288,7 @@ Public Class bOthPayTaxPattern
                 ADDChangeHistory(CorrectedBranchCode, "OthPayTaxPattern", "Auto", Auto_Renamed, "New Auto " & Auto_Renamed, Auto_Renamed, 0, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, Auto_Renamed, 0, Nothing, Nothing, 0)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             dataOthPayTaxPattern = Nothing
         End Try
@@ -344,7 +344,7 @@ Public Class bOthPayTaxPattern
             End If
             UpdateDateAndRateChange = True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateDateAndRateChange", g_modName)
+            Throw LANVOVEXError(ex, "UpdateDateAndRateChange", g_modName)
         Finally
             dataOthPayTaxPattern = Nothing
             vTempRecord = Nothing
@@ -366,7 +366,7 @@ Public Class bOthPayTaxPattern
             Return rsTemp
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetValidPatternList", g_modName)
+            Throw LANVOVEXError(ex, "GetValidPatternList", g_modName)
         Finally
             objData = Nothing
             rsTemp = Nothing
@@ -385,7 +385,7 @@ Public Class bOthPayTaxPattern
             Return rsTemp
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         Finally
             objData = Nothing
             rsTemp = Nothing
@@ -402,7 +402,7 @@ Public Class bOthPayTaxPattern
             Return rsTemp
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForPatternNo", g_modName)
+            Throw LANVOVEXError(ex, "GetListForPatternNo", g_modName)
         Finally
             objData = Nothing
             rsTemp = Nothing
@@ -425,7 +425,7 @@ Public Class bOthPayTaxPattern
             FillProperties()
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetValidRecForPatNoDate", g_modName)
+            Throw LANVOVEXError(ex, "GetValidRecForPatNoDate", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -436,7 +436,7 @@ Public Class bOthPayTaxPattern
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
         End Try
     End Function
 
@@ -448,7 +448,7 @@ Public Class bOthPayTaxPattern
                 IsDuplicate = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsDuplicate", g_modName)
+            Throw LANVOVEXError(ex, "IsDuplicate", g_modName)
         End Try
     End Function
     Public Function IsExisting(ByVal pPatternNo As String) As Boolean
@@ -459,7 +459,7 @@ Public Class bOthPayTaxPattern
                 IsExisting = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsExisting", g_modName)
+            Throw LANVOVEXError(ex, "IsExisting", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -480,7 +480,7 @@ Public Class bOthPayTaxPattern
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsRecordExisting", g_modName)
+            Throw LANVOVEXError(ex, "IsRecordExisting", g_modName)
         Finally
             objData = Nothing
             rsTemp = Nothing
@@ -501,7 +501,7 @@ Public Class bOthPayTaxPattern
             FillProperties()
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetValidRecForSPatNoDate", g_modName)
+            Throw LANVOVEXError(ex, "GetValidRecForSPatNoDate", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -620,7 +620,7 @@ Public Class bOthPayTaxPattern
             End If
             rsTemp = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", g_modName)
+            Throw LANVOVEXError(ex, "RecordChanges", g_modName)
         Finally
             ' objHist is released after every call, so the next call creates a new bChangeHistory.
             objHist = Nothing

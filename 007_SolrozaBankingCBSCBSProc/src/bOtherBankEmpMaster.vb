@@ -155,7 +155,7 @@ Public Class bOtherBankEmpMaster
             End With
             rsMain_Renamed = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -182,7 +182,7 @@ Public Class bOtherBankEmpMaster
             End With
             rsMain_Renamed = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRS", gModuleName)
+            Throw LANVOVEXError(ex, "FillRS", gModuleName)
         End Try
     End Sub
 
@@ -202,7 +202,7 @@ Public Class bOtherBankEmpMaster
             End If
             objData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -241,7 +241,7 @@ Public Class bOtherBankEmpMaster
             objData = Nothing
             Return InsertUpdateRecord
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -273,7 +273,7 @@ Public Class bOtherBankEmpMaster
             objData.InsertUpdateRecord(rsMainHist)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         Finally
             objHist = Nothing
         End Try
@@ -317,7 +317,7 @@ Public Class bOtherBankEmpMaster
             ReverseCorrectionDetails = objData.InsertUpdateRecord(rsMain)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ReverseCorrectionDetails", gModuleName)
+            Throw LANVOVEXError(ex, "ReverseCorrectionDetails", gModuleName)
         End Try
     End Function
 
@@ -327,7 +327,7 @@ Public Class bOtherBankEmpMaster
             objData = New Solroza.Banking.CBS.CBSData.dOtherBankEmpMaster
             GetList = objData.GetList(InstrId, incDeleted, strCon)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -354,7 +354,7 @@ Public Class bOtherBankEmpMaster
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "AuthorisedRecord", gModuleName)
+            Throw LANVOVEXError(ex, "AuthorisedRecord", gModuleName)
         End Try
     End Function
 

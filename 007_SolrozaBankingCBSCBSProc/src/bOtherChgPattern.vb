@@ -93,7 +93,7 @@ Public Class bOtherChgPattern
             Me.PLAcNo = IIf(IsDBNull(rsRow("PLAcNo")), 0, rsRow("PLAcNo")) 'Double
             Me.LimitDP = IIf(IsDBNull(rsRow("LimitDP")), 0, rsRow("LimitDP")) 'Short
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -110,7 +110,7 @@ Public Class bOtherChgPattern
             rsRow("PLAcNo") = Me.PLAcNo 'Double
             rsRow("LimitDP") = Me.LimitDP 'Short
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -133,7 +133,7 @@ Public Class bOtherChgPattern
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -172,7 +172,7 @@ Public Class bOtherChgPattern
             End If
             objOtherChgPattern = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
         ' False comes only from the data layer's own result. Every exception is rethrown.
         Return blnRetVal
@@ -263,7 +263,7 @@ Public Class bOtherChgPattern
             End If
             rsTemp = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
     End Sub
 
@@ -271,10 +271,10 @@ Public Class bOtherChgPattern
         Dim objRNumbers As New bRunningNumbers
         Try
             ' CInt throws OverflowException once the running number exceeds Integer.MaxValue
-            ' (2147483647); it reaches the caller wrapped by VSTLError.
+            ' (2147483647); it reaches the caller wrapped by LANVOVEXError.
             Return CInt(objRNumbers.NextNumber(RunningNumbersEnum.CorrectionBatchId))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCorrectionBatchId", gModuleName)
+            Throw LANVOVEXError(ex, "GetCorrectionBatchId", gModuleName)
         End Try
     End Function
 

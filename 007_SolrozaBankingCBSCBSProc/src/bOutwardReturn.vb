@@ -299,7 +299,7 @@ Public Class bOutwardReturn
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, NAME_OF_PROCUDURE, g_modName)
+            Throw LANVOVEXError(ex, NAME_OF_PROCUDURE, g_modName)
         Finally
         End Try
     End Sub
@@ -348,7 +348,7 @@ Public Class bOutwardReturn
             dr.Item("ReturnPostage") = ReturnPostage
 
         Catch ex As Exception
-            Throw VSTLError(ex, NAME_OF_PROCEDURE, g_modName)
+            Throw LANVOVEXError(ex, NAME_OF_PROCEDURE, g_modName)
         Finally
         End Try
     End Sub
@@ -372,7 +372,7 @@ Public Class bOutwardReturn
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, NAME_OF_PROCEDURE, g_modName)
+            Throw LANVOVEXError(ex, NAME_OF_PROCEDURE, g_modName)
         Finally
             dreOutwardReturn = Nothing
         End Try
@@ -402,7 +402,7 @@ Public Class bOutwardReturn
             ' The whole table is handed to the data layer, including any added row.
             InsertUpdateRecord = dreOutwardReturn.InsertUpdateRecord(rsMain)
         Catch ex As Exception
-            Throw VSTLError(ex, NAME_OF_PROCUDURE, g_modName)
+            Throw LANVOVEXError(ex, NAME_OF_PROCUDURE, g_modName)
         Finally
             dreOutwardReturn = Nothing
         End Try

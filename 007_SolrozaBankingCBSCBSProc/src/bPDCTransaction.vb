@@ -262,7 +262,7 @@ Public Class bPDCTransaction
             If IsNothing(rsMain) OrElse rsMain.Rows.Count = 0 Then Exit Sub
             FillProperties(rsMain.Rows(0))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -336,7 +336,7 @@ Public Class bPDCTransaction
                 Authorised = CShort(dr("Authorised"))
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -346,7 +346,7 @@ Public Class bPDCTransaction
             If IsNothing(rsMain) OrElse rsMain.Rows.Count = 0 Then Exit Sub
             FillRs(rsMain.Rows(0))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -407,7 +407,7 @@ Public Class bPDCTransaction
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -463,7 +463,7 @@ Public Class bPDCTransaction
                 IsValid = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         Finally
             objAcDB = Nothing
             objBranch = Nothing
@@ -494,7 +494,7 @@ Public Class bPDCTransaction
             End If
             GetOtherDetails = True
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         Finally
             objBranch = Nothing
             objbanks = Nothing
@@ -514,7 +514,7 @@ Public Class bPDCTransaction
             FillProperties()
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -544,7 +544,7 @@ Public Class bPDCTransaction
                 InsertUpdateRecord = PDCTrnDtlColl.SaveCollection(UpdateMode)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -572,7 +572,7 @@ Public Class bPDCTransaction
             Me.Spr = pSpr
             Pass = InsertUpdateRecord(DataUpdateEnum.Update)
         Catch ex As Exception
-            Throw VSTLError(ex, "Pass", gModuleName)
+            Throw LANVOVEXError(ex, "Pass", gModuleName)
         End Try
     End Function
     Public Function Reject(ByVal pAutoNo As Integer, ByVal pSpr As Integer, ByVal pAuthoNode As Integer) As Boolean
@@ -595,7 +595,7 @@ Public Class bPDCTransaction
             Me.Spr = pSpr
             Reject = InsertUpdateRecord(DataUpdateEnum.Update)
         Catch ex As Exception
-            Throw VSTLError(ex, "Reject", gModuleName)
+            Throw LANVOVEXError(ex, "Reject", gModuleName)
         End Try
     End Function
 
@@ -604,7 +604,7 @@ Public Class bPDCTransaction
         Try
             GetUnauthorisedEntryList = objData.GetUnauthorisedEntryList(pBranchCode, pTrnDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnauthorisedEntryList", gModuleName)
+            Throw LANVOVEXError(ex, "GetUnauthorisedEntryList", gModuleName)
         End Try
     End Function
 
@@ -613,7 +613,7 @@ Public Class bPDCTransaction
         Try
             GetListForTransactionForClearingMerge = objData.GetListForTransactionForClearingMerge(pBranchCode, pTrnDate, pClgType, pTrnType)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForTransactionForClearingMerge", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForTransactionForClearingMerge", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -661,7 +661,7 @@ Public Class bPDCTransaction
             ' False when no row got that far.
             Return retval
         Catch ex As Exception
-            Throw VSTLError(ex, "IsOverMergingIntoBooking", gModuleName)
+            Throw LANVOVEXError(ex, "IsOverMergingIntoBooking", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -728,7 +728,7 @@ Public Class bPDCTransaction
                 MergeIntoBookingClg = retval
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "MergeIntoBookingClg", gModuleName)
+            Throw LANVOVEXError(ex, "MergeIntoBookingClg", gModuleName)
         End Try
     End Function
 
@@ -745,7 +745,7 @@ Public Class bPDCTransaction
             End If
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetrecordForLotEntryChecking", gModuleName)
+            Throw LANVOVEXError(ex, "GetrecordForLotEntryChecking", gModuleName)
         End Try
     End Function
 
@@ -754,7 +754,7 @@ Public Class bPDCTransaction
         Try
             GetListByAcNo = objData.GetListByAcNo(pBranchCode, pAcNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByAcNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetListByAcNo", gModuleName)
         End Try
     End Function
 
@@ -884,7 +884,7 @@ Public Class bPDCTransaction
             objLoan = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "setLoanRecValues", gModuleName)
+            Throw LANVOVEXError(ex, "setLoanRecValues", gModuleName)
         End Try
     End Function
 

@@ -170,7 +170,7 @@ Public Class bPDCTransactionDet
             FillProperties(rsMain.Rows(0))
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "FillProperties", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
 
     End Sub
@@ -182,7 +182,7 @@ Public Class bPDCTransactionDet
             If IsNothing(dr) Then Exit Sub
 
             ' These four columns are assigned with no null check, so a DBNull in any of them
-            ' fails the conversion and is rethrown through VSTLError.
+            ' fails the conversion and is rethrown through LANVOVEXError.
             PDCAuto = dr("PDCAuto")
             SrNo = dr("SrNo")
             ChequeNo = dr("ChequeNo")
@@ -222,7 +222,7 @@ Public Class bPDCTransactionDet
             '<end 12/02/2002 1109>
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "FillProperties", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
 
     End Sub
@@ -238,7 +238,7 @@ Public Class bPDCTransactionDet
             FillRs(rsMain.Rows(0))
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "FillRs", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
 
     End Sub
@@ -288,7 +288,7 @@ Public Class bPDCTransactionDet
             '<end 12/02/2002 1109>
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "FillRs", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
 
     End Sub
@@ -318,7 +318,7 @@ Public Class bPDCTransactionDet
             If ErrorStr.Trim.Length = 0 Then IsValid = True
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "IsValid", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "IsValid", gModuleName)
         End Try
 
     End Function
@@ -345,7 +345,7 @@ Public Class bPDCTransactionDet
             Return True
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetRecord", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
 
     End Function
@@ -381,7 +381,7 @@ Public Class bPDCTransactionDet
             End If
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
 
     End Function
@@ -396,7 +396,7 @@ Public Class bPDCTransactionDet
             GetList = objData.GetList(pAutoNo)
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetList", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetList", gModuleName)
         End Try
 
     End Function
@@ -408,7 +408,7 @@ Public Class bPDCTransactionDet
             GetListForReturnMaring = objData.GetListForReturnMaring(pAutoNo)
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetListForReturnMaring", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetListForReturnMaring", gModuleName)
         End Try
 
     End Function

@@ -65,19 +65,19 @@ Public Class bPDCTransactionDetColl
                 Return New bPDCTransactionDet
             End If
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "Item", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "Item", gModuleName)
         End Try
     End Function
 
     ''' <summary>
-    ''' Same effect as Remove. An out-of-range index throws and is rethrown through VSTLError.
+    ''' Same effect as Remove. An out-of-range index throws and is rethrown through LANVOVEXError.
     ''' </summary>
     Public Function Delete(ByVal Index As Integer) As Boolean
         Try
             mvarColl.Remove(Index)
             Return True
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "Delete", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "Delete", gModuleName)
         End Try
 
     End Function
@@ -102,7 +102,7 @@ Public Class bPDCTransactionDetColl
             Add = True
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "ADD", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "ADD", gModuleName)
         End Try
 
     End Function
@@ -115,7 +115,7 @@ Public Class bPDCTransactionDetColl
             mvarColl.Add(pdCTrnDtl)
             Return True
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "ADD", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "ADD", gModuleName)
         End Try
     End Function
 
@@ -129,7 +129,7 @@ Public Class bPDCTransactionDetColl
             mvarColl.Remove(Index)
             Return True
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "Remove", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "Remove", gModuleName)
         End Try
     End Function
 
@@ -139,7 +139,7 @@ Public Class bPDCTransactionDetColl
             mvarColl.Clear()
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "Clear", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "Clear", gModuleName)
         End Try
     End Sub
 
@@ -171,7 +171,7 @@ Public Class bPDCTransactionDetColl
             Return True
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "FillCollection", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "FillCollection", gModuleName)
         End Try
     End Function
     '<end 12/02/2002 1116>
@@ -237,7 +237,7 @@ Public Class bPDCTransactionDetColl
             SaveCollection = objTrnDtl.InsertUpdateRecord(rsMain)
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "SaveCollection", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "SaveCollection", gModuleName)
 
         End Try
 

@@ -255,7 +255,7 @@ Public Class bPLRRate
             Authorised = IIf(IsDBNull(rsMain.Rows(0).Item("Authorised")), 0, rsMain.Rows(0).Item("Authorised"))
             marginRate = IIf(IsDBNull(rsMain.Rows(0).Item("marginRate")), 0, rsMain.Rows(0).Item("marginRate"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -289,7 +289,7 @@ Public Class bPLRRate
                 dr.Item("marginRate") = marginRate
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -309,7 +309,7 @@ Public Class bPLRRate
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -364,7 +364,7 @@ Public Class bPLRRate
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -412,7 +412,7 @@ Public Class bPLRRate
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateRateChange ", g_modName)
+            Throw LANVOVEXError(ex, "UpdateRateChange ", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -433,7 +433,7 @@ Public Class bPLRRate
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForRateChange", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordForRateChange", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -449,7 +449,7 @@ Public Class bPLRRate
             rs = objData.GetList()
             GetList = rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         Finally
             objData = Nothing
             rs = Nothing
@@ -464,7 +464,7 @@ Public Class bPLRRate
             rs = objData.GetListForEdit()
             GetListForEdit = rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         Finally
             objData = Nothing
             rs = Nothing
@@ -477,7 +477,7 @@ Public Class bPLRRate
         Try
             GetListForAuthorisation = objData.GetListForAuthorisation(pBranchCode, pSpr)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthorisation", g_modName)
+            Throw LANVOVEXError(ex, "GetListForAuthorisation", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -528,7 +528,7 @@ Public Class bPLRRate
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PassReject", g_modName)
+            Throw LANVOVEXError(ex, "PassReject", g_modName)
         End Try
     End Function
 
@@ -539,7 +539,7 @@ Public Class bPLRRate
         Try
             GetCurrentValidPLRList = objData.GetCurrentValidPLRList(vrWorkingDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCurrentValidPLRList", g_modName)
+            Throw LANVOVEXError(ex, "GetCurrentValidPLRList", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -563,7 +563,7 @@ Public Class bPLRRate
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDescForPatternNo", g_modName)
+            Throw LANVOVEXError(ex, "GetDescForPatternNo", g_modName)
         Finally
             objData = Nothing
             rs = Nothing
@@ -580,7 +580,7 @@ Public Class bPLRRate
             rsMain = objData.GetAllRecordForPatternNo(intPatternCd, Nothing)
             GetAllRecordForPatternNo = rsMain
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAllRecordForPatternNo", g_modName)
+            Throw LANVOVEXError(ex, "GetAllRecordForPatternNo", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -596,7 +596,7 @@ Public Class bPLRRate
             rsMain = objData.getListforRateChange(dtWorkingDate)
             Return rsMain
         Catch ex As Exception
-            Throw VSTLError(ex, "getListforRateChange", g_modName)
+            Throw LANVOVEXError(ex, "getListforRateChange", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -611,7 +611,7 @@ Public Class bPLRRate
             rsMain = objData.getListforOnlyPLRRateChange(dtWorkingDate)
             Return rsMain
         Catch ex As Exception
-            Throw VSTLError(ex, "getListforOnlyPLRRateChange", g_modName)
+            Throw LANVOVEXError(ex, "getListforOnlyPLRRateChange", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -629,7 +629,7 @@ Public Class bPLRRate
         Try
             Return objData.CheckDuplicatePattern(PLRNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckDuplicate", g_modName)
+            Throw LANVOVEXError(ex, "CheckDuplicate", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -641,7 +641,7 @@ Public Class bPLRRate
         Try
             Return objData.DeleteRecord(intPlrNo, sDate, status)
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckDuplicate", g_modName)
+            Throw LANVOVEXError(ex, "CheckDuplicate", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -809,7 +809,7 @@ Public Class bPLRRate
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", g_modName)
+            Throw LANVOVEXError(ex, "RecordChanges", g_modName)
         Finally
             objHist = Nothing
             objBatch = Nothing
@@ -938,7 +938,7 @@ NextAc:
             Next
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ChangeRateforFixedFloat", "")
+            Throw LANVOVEXError(ex, "ChangeRateforFixedFloat", "")
         End Try
 
     End Function
@@ -1040,7 +1040,7 @@ NextAc:
             Next
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ChangeRateforFixedFloat", "")
+            Throw LANVOVEXError(ex, "ChangeRateforFixedFloat", "")
         End Try
 
     End Function

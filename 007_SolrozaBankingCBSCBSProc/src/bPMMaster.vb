@@ -223,7 +223,7 @@ Public Class bPMMaster
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -263,7 +263,7 @@ Public Class bPMMaster
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -286,7 +286,7 @@ Public Class bPMMaster
             End If
             objData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
 
     End Function
@@ -306,7 +306,7 @@ Public Class bPMMaster
             End If
             objData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByCustNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByCustNo", gModuleName)
         End Try
     End Function
 
@@ -326,7 +326,7 @@ Public Class bPMMaster
             End If
             objData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByPMID", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByPMID", gModuleName)
         End Try
     End Function
 
@@ -364,7 +364,7 @@ Public Class bPMMaster
 
             Return rRetVal
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -378,7 +378,7 @@ Public Class bPMMaster
             objDa = New dPMMaster
             GetUnAuthorisedEntryList = objDa.GetUnAuthorisedEntryList(pBranchCode, pSpr)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedEntryList", gModuleName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedEntryList", gModuleName)
         End Try
     End Function
 
@@ -390,7 +390,7 @@ Public Class bPMMaster
             rsMain = objData.GetList(sQuery)
             GetList = rsMain
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 End Class

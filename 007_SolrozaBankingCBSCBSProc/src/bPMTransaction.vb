@@ -277,9 +277,9 @@ Public Class bPMTransaction
                 NoofUnits = IIf(IsDBNull(.Rows(0).Item("NoofUnits")), 0, .Rows(0).Item("NoofUnits"))
             End With
         Catch ex As Exception
-            ' Every failure, including an empty table, is rethrown through VSTLError with the
+            ' Every failure, including an empty table, is rethrown through LANVOVEXError with the
             ' method name and gModuleName.
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
 
     End Sub
@@ -318,7 +318,7 @@ Public Class bPMTransaction
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
 
     End Sub
@@ -339,7 +339,7 @@ Public Class bPMTransaction
             End If
             objData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
 
     End Function
@@ -358,7 +358,7 @@ Public Class bPMTransaction
             End If
             objData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByAuto", gModuleName)
         End Try
 
     End Function
@@ -390,7 +390,7 @@ Public Class bPMTransaction
             objData = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
 
     End Function

@@ -202,7 +202,7 @@ Public Class bPPFControl
             MaxDepositAmt = IIf(IsDBNull(rsMain.Rows(0)("MaxDepositAmt")), 0, rsMain.Rows(0)("MaxDepositAmt"))
             ' IIf evaluates both branches and returns Object, and the value is converted to Short
             ' on assignment. A stored value outside the Short range throws, and the exception is
-            ' rethrown through VSTLError.
+            ' rethrown through LANVOVEXError.
             AmtMultipleof = IIf(IsDBNull(rsMain.Rows(0)("AmtMultipleof")), 0, rsMain.Rows(0)("AmtMultipleof"))
             InterestRate = IIf(IsDBNull(rsMain.Rows(0)("InterestRate")), 0, rsMain.Rows(0)("InterestRate"))
             MinInstYear = IIf(IsDBNull(rsMain.Rows(0)("MinInstYear")), 0, rsMain.Rows(0)("MinInstYear"))
@@ -222,7 +222,7 @@ Public Class bPPFControl
             LoanAvaAfter = IIf(IsDBNull(rsMain.Rows(0)("LoanAvaAfter")), 0, rsMain.Rows(0)("LoanAvaAfter"))
             SecondWithAvaAfter = IIf(IsDBNull(rsMain.Rows(0)("SecondWithAvaAfter")), 0, rsMain.Rows(0)("SecondWithAvaAfter"))
         Catch excExcep As Exception
-            Throw VSTLError(excExcep, cFunName, g_modName)
+            Throw LANVOVEXError(excExcep, cFunName, g_modName)
         End Try
     End Sub
 
@@ -257,7 +257,7 @@ Public Class bPPFControl
             dr("LoanAvaAfter") = IIf(LoanAvaAfter = 0, DBNull.Value, LoanAvaAfter)
             dr("SecondWithAvaAfter") = IIf(SecondWithAvaAfter = 0, DBNull.Value, SecondWithAvaAfter)
         Catch excExcep As Exception
-            Throw VSTLError(excExcep, cFunName, g_modName)
+            Throw LANVOVEXError(excExcep, cFunName, g_modName)
         End Try
     End Sub
 
@@ -288,7 +288,7 @@ Public Class bPPFControl
                 GetRecord = True
             End If
         Catch excExcep As Exception
-            Throw VSTLError(excExcep, cFunName, g_modName)
+            Throw LANVOVEXError(excExcep, cFunName, g_modName)
         Finally
             objData = Nothing
         End Try
@@ -296,7 +296,7 @@ Public Class bPPFControl
     ''' <summary>
     ''' Adds a row for a new record, or logs the changed values and updates the loaded row. It then
     ''' passes the whole table to the data layer and returns that call's result. Any failure is
-    ''' rethrown through VSTLError tagged with cFunName and g_modName.
+    ''' rethrown through LANVOVEXError tagged with cFunName and g_modName.
     ''' </summary>
     Public Function InsertUpdateRecord(ByRef UpdateMode As DataUpdateEnum) As Boolean
         Const cFunName As String = "InsertUpdateRecord"
@@ -328,7 +328,7 @@ Public Class bPPFControl
             FillRs()
             InsertUpdateRecord = objData.InsertUpdateRecord(rsMain)
         Catch excExcep As Exception
-            Throw VSTLError(excExcep, cFunName, g_modName)
+            Throw LANVOVEXError(excExcep, cFunName, g_modName)
         Finally
             objData = Nothing
         End Try
@@ -468,7 +468,7 @@ Public Class bPPFControl
             End With
 
         Catch excExcep As Exception
-            Throw VSTLError(excExcep, cFunName, g_modName)
+            Throw LANVOVEXError(excExcep, cFunName, g_modName)
         End Try
     End Sub
 
@@ -520,7 +520,7 @@ Public Class bPPFControl
                 IsValid = False
             End If
         Catch excExcep As Exception
-            Throw VSTLError(excExcep, cFunName, g_modName)
+            Throw LANVOVEXError(excExcep, cFunName, g_modName)
         End Try
     End Function
 

@@ -220,7 +220,7 @@ Public Class bPPFMaster
             AvailableDepositInstallment = IIf(IsDBNull(rsMain.Rows(0).Item("AvailableDepositInstallment")), 0, rsMain.Rows(0).Item("AvailableDepositInstallment"))
             AvailableLoanAmount = IIf(IsDBNull(rsMain.Rows(0).Item("AvailableLoanAmount")), 0, rsMain.Rows(0).Item("AvailableLoanAmount"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -252,7 +252,7 @@ Public Class bPPFMaster
             dr("AvailableDepositInstallment") = AvailableDepositInstallment
             dr("AvailableLoanAmount") = AvailableLoanAmount
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -274,7 +274,7 @@ Public Class bPPFMaster
             ' Leaving here returns the Boolean default, False.
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -302,7 +302,7 @@ Public Class bPPFMaster
             FillRs()
             Return objData.InsertUpdateRecord(rsMain)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -374,7 +374,7 @@ Public Class bPPFMaster
             objData = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "SetBalanceForYearEndProcess", g_modName)
+            Throw LANVOVEXError(ex, "SetBalanceForYearEndProcess", g_modName)
         End Try
     End Function
 

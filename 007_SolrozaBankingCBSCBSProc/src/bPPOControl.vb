@@ -100,7 +100,7 @@ Public Class bPPOControl
                 Organization = IIf(IsDBNull(.Rows(0).Item("Organization")), 0, .Rows(0).Item("Organization"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     Private Sub FillRs()
@@ -117,7 +117,7 @@ Public Class bPPOControl
                 .Rows(0).Item("Organization") = IIf(CBool(Organization = 0), 0, Organization)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     Public Function GetList() As DataTable
@@ -128,7 +128,7 @@ Public Class bPPOControl
             RetVal = dPPOControl.GetList
             Return RetVal
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             RetVal = Nothing
             dPPOControl = Nothing
@@ -151,7 +151,7 @@ Public Class bPPOControl
             End If
             dPPOControl = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef UpdateMode As DataUpdateEnum) As Boolean
@@ -183,7 +183,7 @@ Public Class bPPOControl
             FillProperties()
             dPPOControl = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     Private Sub RecordChanges()
@@ -237,7 +237,7 @@ Public Class bPPOControl
                 End If
             End With
         Catch ex As Exception
-            Throw (VSTLError(ex, "RecordChanges", gModuleName))
+            Throw (LANVOVEXError(ex, "RecordChanges", gModuleName))
         End Try
     End Sub
 
@@ -249,7 +249,7 @@ Public Class bPPOControl
         Try
             Return dPPOControl.GetAutoNo
         Catch ex As Exception
-            Throw VSTLError(ex, "AutoNo", gModuleName)
+            Throw LANVOVEXError(ex, "AutoNo", gModuleName)
         Finally
             dPPOControl = Nothing
         End Try

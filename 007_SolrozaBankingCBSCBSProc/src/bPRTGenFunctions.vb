@@ -30,7 +30,7 @@ Public Class bPRTGenFunctions : Inherits BusinessCommon
             FileClose(CInt(myVar))
             GetStartTransLineNo = i
         Catch excep As Exception
-            Throw VSTLError(excep, "FillProperties", g_modName)
+            Throw LANVOVEXError(excep, "FillProperties", g_modName)
         End Try
     End Function
 
@@ -80,7 +80,7 @@ Public Class bPRTGenFunctions : Inherits BusinessCommon
 
             FillPassBookPrtVarNames = k
         Catch excep As Exception
-            Throw VSTLError(excep, "FillPassBookPrtVarNames", g_modName)
+            Throw LANVOVEXError(excep, "FillPassBookPrtVarNames", g_modName)
         End Try
     End Function
 

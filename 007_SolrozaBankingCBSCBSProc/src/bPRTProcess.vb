@@ -136,7 +136,7 @@ Public Class bPRTProcess
             GetBalanceConfermation = mStAcnoPrint
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBalanceConfirmation", g_modName)
+            Throw LANVOVEXError(ex, "GetBalanceConfirmation", g_modName)
         Finally
             ' Clears the shared rs field even though this method never loaded it, so rows left
             ' there by an earlier job are dropped.
@@ -252,7 +252,7 @@ Public Class bPRTProcess
             HeaderFtr = True
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "HeaderFtr", g_modName)
+            Throw LANVOVEXError(ex, "HeaderFtr", g_modName)
         End Try
     End Function
 
@@ -321,7 +321,7 @@ Public Class bPRTProcess
             PrintPRT = strFull
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "PrintPRT", g_modName)
+            Throw LANVOVEXError(ex, "PrintPRT", g_modName)
         Finally
         End Try
     End Function
@@ -466,7 +466,7 @@ Public Class bPRTProcess
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFdRenAdvice", g_modName)
+            Throw LANVOVEXError(ex, "GetFdRenAdvice", g_modName)
         Finally
             ' Cleared after printing so these rows do not carry into the next job on this
             ' instance.
@@ -596,7 +596,7 @@ Final:
             openPrtFile = True
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "openPrtFile", g_modName)
+            Throw LANVOVEXError(ex, "openPrtFile", g_modName)
         Finally
             mDataProcess = Nothing
         End Try
@@ -613,7 +613,7 @@ Final:
             GetSiExecut = mStAcnoPrint
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSiExecut", g_modName)
+            Throw LANVOVEXError(ex, "GetSiExecut", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -637,7 +637,7 @@ Final:
             If rs.Rows.Count > 0 Then GetStopPayRevAdv = rs Else GetStopPayRevAdv = Nothing : Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetStopPayRevAdv", g_modName)
+            Throw LANVOVEXError(ex, "GetStopPayRevAdv", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -655,7 +655,7 @@ Final:
             GetLmtDPExcessAdv = mStAcnoPrint
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLmtDPExcessAdv", g_modName)
+            Throw LANVOVEXError(ex, "GetLmtDPExcessAdv", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -673,7 +673,7 @@ Final:
             GetInsurRenew = mStAcnoPrint
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetInsurRenew", g_modName)
+            Throw LANVOVEXError(ex, "GetInsurRenew", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -691,7 +691,7 @@ Final:
             GetPendingInsur = mStAcnoPrint
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPendingInsur", g_modName)
+            Throw LANVOVEXError(ex, "GetPendingInsur", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -709,7 +709,7 @@ Final:
             GetLmtDocExpir = mStAcnoPrint
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLmtDocExpir", g_modName)
+            Throw LANVOVEXError(ex, "GetLmtDocExpir", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -727,7 +727,7 @@ Final:
             GetLmtDocExpirForGenAdv = mStAcnoPrint
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLmtDocExpir", g_modName)
+            Throw LANVOVEXError(ex, "GetLmtDocExpir", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -753,7 +753,7 @@ Final:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFDMature", g_modName)
+            Throw LANVOVEXError(ex, "GetFDMature", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -786,7 +786,7 @@ Final:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetGeneralAdvice", g_modName)
+            Throw LANVOVEXError(ex, "GetGeneralAdvice", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -812,7 +812,7 @@ Final:
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetGeneralAdviceAuto", g_modName)
+            Throw LANVOVEXError(ex, "GetGeneralAdviceAuto", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -829,7 +829,7 @@ Final:
             ObjData = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetGeneralAdviceAutoNew ", g_modName)
+            Throw LANVOVEXError(ex, "GetGeneralAdviceAutoNew ", g_modName)
         Finally
 
         End Try
@@ -880,7 +880,7 @@ Final:
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "getVoucherPrint", g_modName)
+            Throw LANVOVEXError(ex, "getVoucherPrint", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -934,7 +934,7 @@ Final:
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCashVoucherPrint", g_modName)
+            Throw LANVOVEXError(ex, "GetCashVoucherPrint", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -957,7 +957,7 @@ Final:
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOutwdReturnMemo", g_modName)
+            Throw LANVOVEXError(ex, "GetOutwdReturnMemo", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -978,7 +978,7 @@ Final:
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetIwdReturnMemo", g_modName)
+            Throw LANVOVEXError(ex, "GetIwdReturnMemo", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -1002,7 +1002,7 @@ Final:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFdAcknowledgement", g_modName)
+            Throw LANVOVEXError(ex, "GetFdAcknowledgement", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -1028,7 +1028,7 @@ Final:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTdsCerti", g_modName)
+            Throw LANVOVEXError(ex, "GetTdsCerti", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -1054,7 +1054,7 @@ Final:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFdIntAdv", g_modName)
+            Throw LANVOVEXError(ex, "GetFdIntAdv", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -1072,7 +1072,7 @@ Final:
             mDataProcess = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNewImmediatPrint", g_modName)
+            Throw LANVOVEXError(ex, "GetNewImmediatPrint", g_modName)
 
         Finally
         End Try
@@ -1095,7 +1095,7 @@ Final:
             mDateProcess = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FDIntTDSCertiRS", g_modName)
+            Throw LANVOVEXError(ex, "FDIntTDSCertiRS", g_modName)
 
         Finally
 
@@ -1118,7 +1118,7 @@ Final:
             mDateProcess = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "BSNLPRTRs", g_modName)
+            Throw LANVOVEXError(ex, "BSNLPRTRs", g_modName)
 
         Finally
 
@@ -1142,7 +1142,7 @@ Final:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ThanksToIntroducer", g_modName)
+            Throw LANVOVEXError(ex, "ThanksToIntroducer", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -1164,7 +1164,7 @@ Final:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "NewAcConformation ", g_modName)
+            Throw LANVOVEXError(ex, "NewAcConformation ", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -1186,7 +1186,7 @@ Final:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "MinBalanceNotMaintein", g_modName)
+            Throw LANVOVEXError(ex, "MinBalanceNotMaintein", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -1209,7 +1209,7 @@ Final:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InspectionNotDone", g_modName)
+            Throw LANVOVEXError(ex, "InspectionNotDone", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -1231,7 +1231,7 @@ Final:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "AcBecomeNpa", g_modName)
+            Throw LANVOVEXError(ex, "AcBecomeNpa", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -1252,7 +1252,7 @@ Final:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InstallmentNotPaid", g_modName)
+            Throw LANVOVEXError(ex, "InstallmentNotPaid", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -1268,7 +1268,7 @@ Final:
             Return ObjData.InstallmentDueIntimation(BrCode, CustInd, StAcno, EndAcno, Stdate, EndDate, mShowSecondDate, mFromAmt, mToAmt)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InstallmentDueIntimation", g_modName)
+            Throw LANVOVEXError(ex, "InstallmentDueIntimation", g_modName)
         End Try
     End Function
 
@@ -1288,7 +1288,7 @@ Final:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLimitSanction", g_modName)
+            Throw LANVOVEXError(ex, "GetLimitSanction", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -1309,7 +1309,7 @@ Final:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLienCancel", g_modName)
+            Throw LANVOVEXError(ex, "GetLienCancel", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -1329,7 +1329,7 @@ Final:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "DepMatOdNew", g_modName)
+            Throw LANVOVEXError(ex, "DepMatOdNew", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -1349,7 +1349,7 @@ Final:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "BGExpRevExtInvk", g_modName)
+            Throw LANVOVEXError(ex, "BGExpRevExtInvk", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -1371,7 +1371,7 @@ Final:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "LockerApplication", g_modName)
+            Throw LANVOVEXError(ex, "LockerApplication", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -1393,7 +1393,7 @@ Final:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "VisaPassport", g_modName)
+            Throw LANVOVEXError(ex, "VisaPassport", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -1415,7 +1415,7 @@ Final:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAllCharges", g_modName)
+            Throw LANVOVEXError(ex, "GetAllCharges", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -1436,7 +1436,7 @@ Final:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDebitBalance", g_modName)
+            Throw LANVOVEXError(ex, "GetDebitBalance", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -1456,7 +1456,7 @@ Final:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "NewDepositRate", g_modName)
+            Throw LANVOVEXError(ex, "NewDepositRate", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -1477,7 +1477,7 @@ Final:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "SurityNotice", g_modName)
+            Throw LANVOVEXError(ex, "SurityNotice", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -1500,7 +1500,7 @@ Final:
 
             OCCReminderPRt = OstnPrint
         Catch ex As Exception
-            Throw VSTLError(ex, "OCCReminderPRt", g_modName)
+            Throw LANVOVEXError(ex, "OCCReminderPRt", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -1526,7 +1526,7 @@ next1:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "OBCReminderPRt", g_modName)
+            Throw LANVOVEXError(ex, "OBCReminderPRt", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -1548,7 +1548,7 @@ next1:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "OCcAckno", g_modName)
+            Throw LANVOVEXError(ex, "OCcAckno", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -1569,7 +1569,7 @@ next1:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "MinorToMajor", g_modName)
+            Throw LANVOVEXError(ex, "MinorToMajor", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -1592,7 +1592,7 @@ next1:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "QISStmtNotSubmit", g_modName)
+            Throw LANVOVEXError(ex, "QISStmtNotSubmit", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -1615,7 +1615,7 @@ next1:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ApprLetterToParty", g_modName)
+            Throw LANVOVEXError(ex, "ApprLetterToParty", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -1638,7 +1638,7 @@ next1:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InOperativeAcTrn", g_modName)
+            Throw LANVOVEXError(ex, "InOperativeAcTrn", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -1660,7 +1660,7 @@ next1:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UsedCheque", g_modName)
+            Throw LANVOVEXError(ex, "UsedCheque", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -1683,7 +1683,7 @@ next1:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetChargesAdvice", g_modName)
+            Throw LANVOVEXError(ex, "GetChargesAdvice", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -1701,7 +1701,7 @@ next1:
             mDataProcess = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PPFAgentCommision", g_modName)
+            Throw LANVOVEXError(ex, "PPFAgentCommision", g_modName)
 
         Finally
         End Try
@@ -1720,7 +1720,7 @@ next1:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GETCCRENEW", g_modName)
+            Throw LANVOVEXError(ex, "GETCCRENEW", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -1734,7 +1734,7 @@ next1:
             llsDT = mDataProcess.GetChequeClearingCertificates(pBranchCode, pCustInd, pStAcno, pEndAcno, pStDate, pEndDate, pShowSecondDate, pFromAmt, pToAmt, pWorkingDate, pStartChqNo, pEndChqNo)
             Return llsDT
         Catch ex As Exception
-            Throw VSTLError(ex, "GetChequeClearingCertificates", g_modName)
+            Throw LANVOVEXError(ex, "GetChequeClearingCertificates", g_modName)
         Finally
             mDataProcess = Nothing
         End Try
@@ -1748,7 +1748,7 @@ next1:
             llsDT = mDataProcess.GetDataTableForNewFdAdvice(pBranchCode, pAcNo, pDepNo)
             Return llsDT
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDataTableForNewFdAdvice", g_modName)
+            Throw LANVOVEXError(ex, "GetDataTableForNewFdAdvice", g_modName)
         Finally
             mDataProcess = Nothing
         End Try
@@ -1762,7 +1762,7 @@ next1:
             llsDT = mDataProcess.GetDataTableForOverDraft(pBranchCode, FAcNo, TAcNo, pDate, FDODInt, TDate, SelTYpe, mFromDate, mToDate)
             Return llsDT
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDataTableOverDraft", g_modName)
+            Throw LANVOVEXError(ex, "GetDataTableOverDraft", g_modName)
         Finally
             mDataProcess = Nothing
         End Try
@@ -1775,7 +1775,7 @@ next1:
             llsDT = mDataProcess.GetDataTableNSCKVP(RegNo, FromDate, ToDate, MatuRityDtWise, FromCertiNo, ToCertiNo, FromAcNo, ToAcNo)
             Return llsDT
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDataTableNSCKVP", g_modName)
+            Throw LANVOVEXError(ex, "GetDataTableNSCKVP", g_modName)
         Finally
             mDataProcess = Nothing
         End Try
@@ -1788,7 +1788,7 @@ next1:
             llsDT = mDataProcess.GetKVPLICMatureData(SNCode, fromCustNo, ToCustNo, FromDate, ToDate)
             Return llsDT
         Catch ex As Exception
-            Throw VSTLError(ex, "GetKVPLICMatureData", g_modName)
+            Throw LANVOVEXError(ex, "GetKVPLICMatureData", g_modName)
         Finally
             mDataProcess = Nothing
         End Try
@@ -1819,7 +1819,7 @@ next1:
             GetStrFrmStockTran = Str
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetStrFrmStockTran", g_modName)
+            Throw LANVOVEXError(ex, "GetStrFrmStockTran", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -1840,7 +1840,7 @@ next1:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTDSProjection", g_modName)
+            Throw LANVOVEXError(ex, "GetTDSProjection", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -1862,7 +1862,7 @@ next1:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPDCtransaction", g_modName)
+            Throw LANVOVEXError(ex, "GetPDCtransaction", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -1884,7 +1884,7 @@ next1:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLockerRentReceipt", g_modName)
+            Throw LANVOVEXError(ex, "GetLockerRentReceipt", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -1900,7 +1900,7 @@ next1:
             llsDT = ObjData.GetAcCloseCertificate(pFromAcNo, pToAcNo, pFromCloseDate, pToCloseDate, AdvLoan)
             ObjData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcCloseCertificate", g_modName)
+            Throw LANVOVEXError(ex, "GetAcCloseCertificate", g_modName)
         End Try
         Return llsDT
     End Function
@@ -1915,7 +1915,7 @@ next1:
             llsDT = ObjData.GetAdviceMessage(pFromAcNo, pToAcNo, pFromCloseDate, WorkingDate, voucherType, CrdrType, summary)
             ObjData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAdviceMessage", g_modName)
+            Throw LANVOVEXError(ex, "GetAdviceMessage", g_modName)
         End Try
         Return llsDT
     End Function
@@ -1928,7 +1928,7 @@ next1:
             tmpRs = mDataProcess.GETNpaAccountForNotice(fromACNo, ToAcNo, mBaseType, mWorkingDate, FromDate, ToDate, fromHealthCode, toHealthCode, mWithSuitAcList, bankNature)
             Return tmpRs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNpaAccountForNotice", g_modName)
+            Throw LANVOVEXError(ex, "GetNpaAccountForNotice", g_modName)
         Finally
             mDataProcess = Nothing
         End Try
@@ -1941,7 +1941,7 @@ next1:
             tmprs = mDataProcess.getCustoDocNotReceived(mStAcNo, mEnAcNo)
             Return tmprs
         Catch ex As Exception
-            Throw VSTLError(ex, "getCustoDocNotReceived", g_modName)
+            Throw LANVOVEXError(ex, "getCustoDocNotReceived", g_modName)
         Finally
             mDataProcess = Nothing
         End Try
@@ -1955,7 +1955,7 @@ next1:
             istrue = mDataProcess.GetAccountTypeisSoc(Acode)
             Return istrue
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAccountTypeisSoc", g_modName)
+            Throw LANVOVEXError(ex, "GetAccountTypeisSoc", g_modName)
         Finally
             mDataProcess = Nothing
         End Try
@@ -1973,7 +1973,7 @@ next1:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetClientQuery", g_modName)
+            Throw LANVOVEXError(ex, "GetClientQuery", g_modName)
         Finally
             rs = Nothing
         End Try
@@ -1996,7 +1996,7 @@ next1:
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetClientQuery", g_modName)
+            Throw LANVOVEXError(ex, "GetClientQuery", g_modName)
         Finally
             OstnPrint = Nothing
         End Try
@@ -2016,7 +2016,7 @@ next1:
             If tmprs.Rows.Count = 0 Then Return Nothing
             Return tmprs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCreditGradeRateChange", g_modName)
+            Throw LANVOVEXError(ex, "GetCreditGradeRateChange", g_modName)
         End Try
     End Function
     Public Function GetNominees(ByVal BrCode As Short, ByVal mFromAcno As Double, ByVal mToAcno As Double, ByVal mFromDate As Date, ByVal mToDate As Date) As DataTable
@@ -2030,7 +2030,7 @@ next1:
             If tmprs.Rows.Count = 0 Then Return Nothing
             Return tmprs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNominees", g_modName)
+            Throw LANVOVEXError(ex, "GetNominees", g_modName)
         End Try
     End Function
     Public Function GetGoldAuctionIntiToCust(ByVal BrCode As Short, ByVal mFromAcno As Double, ByVal mToAcno As Double, ByVal mFromDate As Date, ByVal mToDate As Date) As DataTable
@@ -2044,7 +2044,7 @@ next1:
             If tmprs.Rows.Count = 0 Then Return Nothing
             Return tmprs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetGoldAuctionIntiToCust", g_modName)
+            Throw LANVOVEXError(ex, "GetGoldAuctionIntiToCust", g_modName)
         End Try
     End Function
     Public Function GetListForSubMemberReturn(ByVal pDate As Date, ByVal pDestSortCode As String) As DataTable
@@ -2054,7 +2054,7 @@ next1:
             mDataProcess = New dPRTProcess
             mTmpRS = mDataProcess.GetListForSubMemberReturn(pDate, pDestSortCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForSubMemberReturn", g_modName)
+            Throw LANVOVEXError(ex, "GetListForSubMemberReturn", g_modName)
         Finally
             mDataProcess = Nothing
         End Try
@@ -2071,7 +2071,7 @@ next1:
             If tmprs.Rows.Count = 0 Then Return Nothing
             Return tmprs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAgreementofLockerData", g_modName)
+            Throw LANVOVEXError(ex, "GetAgreementofLockerData", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -2086,7 +2086,7 @@ next1:
 
             Return Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkVoucherPrint", g_modName)
+            Throw LANVOVEXError(ex, "MarkVoucherPrint", g_modName)
         End Try
     End Function
 
@@ -2098,7 +2098,7 @@ next1:
             Return ObjData.GetKYCDetailsPendlingRecords(mBranchCode, fromACNo, ToAcNo, mBaseType, mWorkingDate, FromDate, ToDate)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetKYCDetailsPendlingRecords", g_modName)
+            Throw LANVOVEXError(ex, "GetKYCDetailsPendlingRecords", g_modName)
         Finally
             ObjData = Nothing
         End Try
@@ -2112,7 +2112,7 @@ next1:
             Return ObjData.GetFrequentChequeReturnLetter(mBranchCode, fromACNo, ToAcNo, mBaseType, mWorkingDate, FromDate, ToDate, NoOfTimes)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetFrequentChequeReturnLetter", g_modName)
+            Throw LANVOVEXError(ex, "GetFrequentChequeReturnLetter", g_modName)
         Finally
             ObjData = Nothing
         End Try
@@ -2125,7 +2125,7 @@ next1:
             Return ObjData.GetDisbursementDueReminder(mbranchcode, mvarStDate, mvarEnDate, mFromAcNo, mToAcNo)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDisbursementDueReminder", g_modName)
+            Throw LANVOVEXError(ex, "GetDisbursementDueReminder", g_modName)
         Finally
             ObjData = Nothing
         End Try

@@ -61,7 +61,7 @@ Public Class bPartyStatement
             Next
             Return ds
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPartyStatementForDab", g_modName)
+            Throw LANVOVEXError(ex, "GetPartyStatementForDab", g_modName)
         End Try
     End Function
 
@@ -117,7 +117,7 @@ Public Class bPartyStatement
             Next
             Return ds
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPartyStatementForEmail", g_modName)
+            Throw LANVOVEXError(ex, "GetPartyStatementForEmail", g_modName)
         Finally
             BAcTrn = Nothing : dPartyStmt = Nothing
         End Try
@@ -154,7 +154,7 @@ Public Class bPartyStatement
             Next
             Return ds
         Catch ex As Exception
-            Throw VSTLError(ex, "GetStatementListForMultipleAcEVBEFEN", g_modName)
+            Throw LANVOVEXError(ex, "GetStatementListForMultipleAcEVBEFEN", g_modName)
         Finally
             dPartyStmt = Nothing
         End Try
@@ -165,7 +165,7 @@ Public Class bPartyStatement
             Dim dAcAsset As New dPartyStatement
             Return dAcAsset.GetLoanRecordForStatementPeldavo(pAcNo, mWorkingDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLoanRecordForStatementPeldavo", g_modName)
+            Throw LANVOVEXError(ex, "GetLoanRecordForStatementPeldavo", g_modName)
         End Try
     End Function
 
@@ -285,7 +285,7 @@ Public Class bPartyStatement
             Next
             Return ds
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLoanStatementForPeldavo", g_modName)
+            Throw LANVOVEXError(ex, "GetLoanStatementForPeldavo", g_modName)
         Finally
             ' The return value is taken before Finally runs, so clearing ds here does not clear
             ' what the caller gets.

@@ -127,7 +127,7 @@ Public Class bPassBook
     Private Sub FillProperties()
         Try
             ' Column values are narrowed to the property types on assignment. A stored value
-            ' outside Short range throws and is rethrown through VSTLError.
+            ' outside Short range throws and is rethrown through LANVOVEXError.
             BranchCode = IIf(IsDBNull(rsMain.Rows(0)("BranchCode")), 0, rsMain.Rows(0)("BranchCode"))
             Acno = IIf(IsDBNull(rsMain.Rows(0)("Acno")), 0, rsMain.Rows(0)("Acno"))
             DepositNumber = IIf(IsDBNull(rsMain.Rows(0)("DepositNumber")), 0, rsMain.Rows(0)("DepositNumber"))
@@ -142,7 +142,7 @@ Public Class bPassBook
             ' DBNull.
             LastPrintedDate = IIf(IsDBNull(rsMain.Rows(0)("LastPrintedDate")), DBNull.Value, rsMain.Rows(0)("LastPrintedDate"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -168,7 +168,7 @@ Public Class bPassBook
             dr("LinesPrinted") = IIf(LinesPrinted = 0, DBNull.Value, LinesPrinted)
             dr("LastPrintedDate") = IIf(IsNothing(LastPrintedDate), DBNull.Value, LastPrintedDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -183,7 +183,7 @@ Public Class bPassBook
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -211,7 +211,7 @@ Public Class bPassBook
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -226,7 +226,7 @@ Public Class bPassBook
 
             GetRecordsForPassbook = objData.GetRecordsForPassbook(pAcNo, pFromDate, blnGetNotPrinted)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordsForPassbook", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordsForPassbook", g_modName)
         Finally
             objData = Nothing
         End Try

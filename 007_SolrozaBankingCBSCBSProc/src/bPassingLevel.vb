@@ -67,7 +67,7 @@ Partial Public Class bPassingLevel
     ''' </summary>
     Private rsMain As New DataTable
     ''' <summary>
-    ''' Every method passes this name and its own name to VSTLError when rethrowing.
+    ''' Every method passes this name and its own name to LANVOVEXError when rethrowing.
     ''' </summary>
     Const g_modName As String = "Solroza.Banking.CBS." & "CBSProc" & ".bPassingLevel"
 
@@ -423,9 +423,9 @@ Partial Public Class bPassingLevel
                 GetRecord = False
             End If
         Catch ex As Exception
-            ' The exception is always rethrown through VSTLError, so no error is swallowed here.
+            ' The exception is always rethrown through LANVOVEXError, so no error is swallowed here.
             ' The same holds for every method below.
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
 
         End Try
@@ -498,7 +498,7 @@ Partial Public Class bPassingLevel
             InsertUpdateRecord = bInsertResult
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -514,7 +514,7 @@ Partial Public Class bPassingLevel
             rsMyPassingLevel = oPassingLevel.GetList()
             Return rsMyPassingLevel
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         End Try
     End Function
     '
@@ -526,7 +526,7 @@ Partial Public Class bPassingLevel
             rsMyPassingLevel = oPassingLevel.GetList(intListOpt)
             Return rsMyPassingLevel
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         End Try
     End Function
 
@@ -539,7 +539,7 @@ Partial Public Class bPassingLevel
             rsMyPassingLevel = oPassingLevel.GetList(BranchGrade, CurrencyCode)
             Return rsMyPassingLevel
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         End Try
     End Function
 
@@ -551,7 +551,7 @@ Partial Public Class bPassingLevel
             rsMyPassingLevel = oPassingLevel.GetAllLevels(BranchGrade, CurrencyCode)
             Return rsMyPassingLevel
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAllLevels", g_modName)
+            Throw LANVOVEXError(ex, "GetAllLevels", g_modName)
         Finally
             ' Clearing the locals does not affect the caller, because Return has already taken the
             ' table.
@@ -744,7 +744,7 @@ Partial Public Class bPassingLevel
                 rschng.AddChanges(CorrectedBranchCode, iBatCode, "passinglevel_net", "IBEntryAllowed", CInt(GetShortValue(rsMain.Rows(0)("IBEntryAllowed"))), "Old IBEntryAllowed: " & CInt(GetShortValue(rsMain.Rows(0)("IBEntryAllowed"))), Me.IBEntryAllowed, "New IBEntryAllowed: " & CStr(Me.IBEntryAllowed), Me.Code, Me.BranchGrade, EntryDate, LastCorrectionOpr, LastCorrectionOpr, 1, CorrectedNode, System.DBNull.Value, Me.Code, curCurrencyNumCode, Nothing, Nothing)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", g_modName)
+            Throw LANVOVEXError(ex, "RecordChanges", g_modName)
         End Try
 
     End Sub

@@ -96,7 +96,7 @@ Public Class bPasswordReqMaster
             UserRights = CType(IIf(IsDBNull(rsMain.Rows(0)("UserRights")), "", rsMain.Rows(0)("UserRights")), String)
             TermRights = CType(IIf(IsDBNull(rsMain.Rows(0)("TermRights")), "", rsMain.Rows(0)("TermRights")), String)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -116,7 +116,7 @@ Public Class bPasswordReqMaster
             dr("UserRights") = IIf(UserRights = "", DBNull.Value, UserRights)
             dr("TermRights") = IIf(TermRights = "", DBNull.Value, TermRights)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
 
         End Try
     End Sub
@@ -135,7 +135,7 @@ Public Class bPasswordReqMaster
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -159,7 +159,7 @@ Public Class bPasswordReqMaster
             FillRs()
             Return objData.InsertUpdateRecord(rsMain)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -177,7 +177,7 @@ Public Class bPasswordReqMaster
                 Return objData.GetList(pMenuId)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         Finally
             objData = Nothing
         End Try

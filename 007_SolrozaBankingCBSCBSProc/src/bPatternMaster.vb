@@ -52,7 +52,7 @@ Public Class bPatternMaster
             Code = CType(IIf(IsDBNull(rsMain.Rows(0)("Code")), 0, rsMain.Rows(0)("Code")), Short)
             Description = CType(IIf(IsDBNull(rsMain.Rows(0)("Description")), "", rsMain.Rows(0)("Description")), String)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -68,7 +68,7 @@ Public Class bPatternMaster
             dr("Description") = IIf(Description = "", DBNull.Value, Description)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
 
         End Try
     End Sub
@@ -84,7 +84,7 @@ Public Class bPatternMaster
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -106,7 +106,7 @@ Public Class bPatternMaster
             FillRs()
             Return objData.InsertUpdateRecord(rsMain)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -125,7 +125,7 @@ Public Class bPatternMaster
                 GetList = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         Finally
             objData = Nothing
         End Try

@@ -10,7 +10,7 @@ Public Class bPayOrderTransactions
     Inherits BusinessCommon
     Implements IDisposable
     ''' <summary>
-    ''' Passed to VSTLError with each method's name so that wrapped exceptions say where they came
+    ''' Passed to LANVOVEXError with each method's name so that wrapped exceptions say where they came
     ''' from.
     ''' </summary>
     Private Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bPayOrderTransactions"
@@ -385,7 +385,7 @@ Public Class bPayOrderTransactions
             mvarDebitAcno = IIf(IsDBNull(rsMain.Rows(0)("DebitAcno")), 0, rsMain.Rows(0)("DebitAcno"))
             mvarPaidByBranch = IIf(IsDBNull(rsMain.Rows(0)("PaidByBranch")), 0, rsMain.Rows(0)("PaidByBranch"))
         Catch ex As Exception
-            Throw VSTLError(ex, cFnM, g_modName)
+            Throw LANVOVEXError(ex, cFnM, g_modName)
         End Try
     End Sub
 
@@ -437,7 +437,7 @@ Public Class bPayOrderTransactions
             dr("DebitAcno") = IIf(mvarDebitAcno = 0, System.DBNull.Value, mvarDebitAcno)
             dr("PaidByBranch") = IIf(mvarPaidByBranch = 0, System.DBNull.Value, mvarPaidByBranch)
         Catch ex As Exception
-            Throw VSTLError(ex, cFnM, g_modName)
+            Throw LANVOVEXError(ex, cFnM, g_modName)
         End Try
     End Sub
 
@@ -461,7 +461,7 @@ Public Class bPayOrderTransactions
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, cFnM, g_modName)
+            Throw LANVOVEXError(ex, cFnM, g_modName)
         Finally
             objPayOrderTransactions = Nothing
         End Try
@@ -495,7 +495,7 @@ Public Class bPayOrderTransactions
                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1242") & vbCrLf
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, cFnM, g_modName)
+            Throw LANVOVEXError(ex, cFnM, g_modName)
         Finally
             objPayOrderTransactions = Nothing
         End Try
@@ -536,7 +536,7 @@ Public Class bPayOrderTransactions
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, cFnM, g_modName)
+            Throw LANVOVEXError(ex, cFnM, g_modName)
         Finally
             objPayOrderTxn = Nothing
         End Try
@@ -567,7 +567,7 @@ Public Class bPayOrderTransactions
             bRet = objPayOrderTransactions.InsertUpdateRecord(rsMain)
             InsertUpdateRecord = bRet
         Catch ex As Exception
-            Throw VSTLError(ex, cFnM, g_modName)
+            Throw LANVOVEXError(ex, cFnM, g_modName)
         Finally
             objPayOrderTransactions = Nothing
         End Try
@@ -604,7 +604,7 @@ Public Class bPayOrderTransactions
                     strMsg = ""
             End Select
         Catch ex As Exception
-            Throw VSTLError(ex, cFnM, g_modName)
+            Throw LANVOVEXError(ex, cFnM, g_modName)
         End Try
     End Function
 
@@ -648,7 +648,7 @@ Public Class bPayOrderTransactions
             Next i
             GetListForPrinting = rsTemp
         Catch ex As Exception
-            Throw VSTLError(ex, cFnM, g_modName)
+            Throw LANVOVEXError(ex, cFnM, g_modName)
         Finally
             objPayOrderTransactions = Nothing
             ' This only clears the local variable. The function result already refers to the
@@ -680,7 +680,7 @@ Public Class bPayOrderTransactions
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, cFnM, g_modName)
+            Throw LANVOVEXError(ex, cFnM, g_modName)
         Finally
             objPayOrderTransactions = Nothing
         End Try
@@ -733,7 +733,7 @@ Public Class bPayOrderTransactions
             objPayOrderTransactions = New dPayOrderTransactions
             GetRecordForTransGrid = objPayOrderTransactions.GetRecordForTransGrid(iBranchID, iAcNo, iTrnDate, iInstrumentNo, iAmount)
         Catch ex As Exception
-            Throw VSTLError(ex, cFnM, g_modName)
+            Throw LANVOVEXError(ex, cFnM, g_modName)
         End Try
     End Function
 End Class

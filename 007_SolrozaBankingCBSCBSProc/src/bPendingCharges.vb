@@ -181,7 +181,7 @@ Public Class bPendingCharges
     ''' Copies only the first row of rsMain into the properties. NULL numeric columns become 0 and
     ''' NULL dates become DBNull.Value, so a property read back as 0 may have been NULL in the
     ''' table. With Option Strict Off each value is converted implicitly, and a failed conversion is
-    ''' wrapped by VSTLError.
+    ''' wrapped by LANVOVEXError.
     ''' </summary>
     Private Sub FillProperties()
         Const conRoutineName As String = "FillProperties"
@@ -205,7 +205,7 @@ Public Class bPendingCharges
                 .TrnType = IIf(IsDbNull(rsMain.Rows(0)("TrnType")), 0, rsMain.Rows(0)("TrnType"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, conRoutineName, g_modName)
+            Throw LANVOVEXError(ex, conRoutineName, g_modName)
         End Try
     End Sub
 
@@ -243,7 +243,7 @@ Public Class bPendingCharges
             dr("TrnType") = IIf(TrnType = 0, DBNull.Value, TrnType)
 
         Catch ex As Exception
-            Throw VSTLError(ex, conRoutineName, g_modName)
+            Throw LANVOVEXError(ex, conRoutineName, g_modName)
         End Try
     End Sub
 
@@ -267,14 +267,14 @@ Public Class bPendingCharges
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, conRoutineName, g_modName)
+            Throw LANVOVEXError(ex, conRoutineName, g_modName)
         Finally
             dpc = Nothing
         End Try
     End Function
 
     ''' <summary>
-    ''' Returns whatever dpc.InsertUpdateRecord reports. Every error is rethrown through VSTLError
+    ''' Returns whatever dpc.InsertUpdateRecord reports. Every error is rethrown through LANVOVEXError
     ''' rather than returned as False.
     ''' </summary>
     Public Function InsertUpdateRecord(ByRef UpdateMode As EnumClass.DataUpdateEnum) As Boolean
@@ -306,7 +306,7 @@ Public Class bPendingCharges
 
             InsertUpdateRecord = lOk
         Catch ex As Exception
-            Throw VSTLError(ex, conRoutineName, g_modName)
+            Throw LANVOVEXError(ex, conRoutineName, g_modName)
         Finally
             dpc = Nothing
         End Try
@@ -320,7 +320,7 @@ Public Class bPendingCharges
 
             GetPendingChargesAsOnForAcNo = dpc.GetPendingChargesAsOnForAcNo(pAsOn, pAcNo)
         Catch ex As Exception
-            Throw VSTLError(ex, conRoutineName, g_modName)
+            Throw LANVOVEXError(ex, conRoutineName, g_modName)
         Finally
             dpc = Nothing
         End Try
@@ -333,7 +333,7 @@ Public Class bPendingCharges
 
             GetListOfPendingChgForAcNo = dpc.GetListOfPendingChgForAcNo(pAsOn, pAcNo)
         Catch ex As Exception
-            Throw VSTLError(ex, conRoutineName, g_modName)
+            Throw LANVOVEXError(ex, conRoutineName, g_modName)
         Finally
             dpc = Nothing
         End Try
@@ -346,7 +346,7 @@ Public Class bPendingCharges
 
             GetListOfPendingChgForDate = dpc.GetListOfPendingChgForDate(pAsOn)
         Catch ex As Exception
-            Throw VSTLError(ex, conRoutineName, g_modName)
+            Throw LANVOVEXError(ex, conRoutineName, g_modName)
         Finally
             dpc = Nothing
         End Try
@@ -365,7 +365,7 @@ Public Class bPendingCharges
 
             GetTotalPendingChargesForAcNo = dpc.GetTotalPendingChargesForAcNo(pAcNo)
         Catch ex As Exception
-            Throw VSTLError(ex, conRoutineName, g_modName)
+            Throw LANVOVEXError(ex, conRoutineName, g_modName)
         End Try
     End Function
 

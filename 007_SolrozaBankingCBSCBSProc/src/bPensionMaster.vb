@@ -470,7 +470,7 @@ Public Class bPensionMaster
 
             FillProperties(rsMain.Rows(0))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -541,7 +541,7 @@ Public Class bPensionMaster
             TotalCommutedAmount = IIf(IsDBNull(dr("TotalCommutedAmount")), 0, dr("TotalCommutedAmount"))
             Exit Sub
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -552,7 +552,7 @@ Public Class bPensionMaster
 
             FillRs(rsMain.Rows(0))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -630,7 +630,7 @@ Public Class bPensionMaster
 
             Exit Sub
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -648,7 +648,7 @@ Public Class bPensionMaster
             FillProperties()
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function GetRecord(ByVal AutoNo As Long) As Boolean
@@ -663,7 +663,7 @@ Public Class bPensionMaster
             FillProperties()
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -710,7 +710,7 @@ Public Class bPensionMaster
             PensionMaster = Nothing
             Return blnResult
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     Public Function ClosePension() As Boolean
@@ -724,7 +724,7 @@ Public Class bPensionMaster
 
             Return blnResult
         Catch ex As Exception
-            Throw VSTLError(ex, "ClosePension", gModuleName)
+            Throw LANVOVEXError(ex, "ClosePension", gModuleName)
         End Try
     End Function
 
@@ -735,7 +735,7 @@ Public Class bPensionMaster
             Dim PensionMaster As dPensionMaster = New dPensionMaster()
             rs = PensionMaster.GetList(BranchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
 
         Return rs
@@ -747,7 +747,7 @@ Public Class bPensionMaster
             Dim PensionMaster As dPensionMaster = New dPensionMaster()
             rs = PensionMaster.GetUnAuthorisedEntryList(pBranchCode, pSpr)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedEntryList", gModuleName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedEntryList", gModuleName)
         End Try
 
         Return rs
@@ -759,7 +759,7 @@ Public Class bPensionMaster
             Dim PensionMaster As dPensionMaster = New dPensionMaster()
             rs = PensionMaster.GetUnAuthorisedCloseList(pBranchCode, pSpr)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedCloseList", gModuleName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedCloseList", gModuleName)
         End Try
 
         Return rs
@@ -772,7 +772,7 @@ Public Class bPensionMaster
             Dim PensionMaster As dPensionMaster = New dPensionMaster()
             rs = PensionMaster.GetUnAuthorisedCorrectionList(pBranchCode, pSpr)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedCorrectionList", gModuleName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedCorrectionList", gModuleName)
         End Try
 
         Return rs
@@ -783,7 +783,7 @@ Public Class bPensionMaster
             Dim PensionMaster As dPensionMaster = New dPensionMaster()
             Return PensionMaster.CheckDuplicate(PPONo)
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckDuplicate", gModuleName)
+            Throw LANVOVEXError(ex, "CheckDuplicate", gModuleName)
         End Try
     End Function
 
@@ -864,7 +864,7 @@ Public Class bPensionMaster
 
             IsValid = True
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         Finally
             oAccount = Nothing
             oBranch = Nothing
@@ -967,7 +967,7 @@ Public Class bPensionMaster
 
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "Pass", gModuleName)
+            Throw LANVOVEXError(ex, "Pass", gModuleName)
         Finally
             PensionMaster = Nothing
             oHistory = Nothing
@@ -1083,7 +1083,7 @@ Public Class bPensionMaster
             End If
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "Reject", gModuleName)
+            Throw LANVOVEXError(ex, "Reject", gModuleName)
         Finally
             PensionMaster = Nothing
         End Try
@@ -1406,7 +1406,7 @@ Public Class bPensionMaster
 
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         Finally
             oHistory = Nothing
             oPensionMaster = Nothing
@@ -1420,7 +1420,7 @@ Public Class bPensionMaster
             Dim oPensionMaster As dPensionMaster = New dPensionMaster()
             Return oPensionMaster.GetAutoNo(PPONo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAutoNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetAutoNo", gModuleName)
         End Try
     End Function
 
@@ -1429,7 +1429,7 @@ Public Class bPensionMaster
             Dim oPensionMaster As dPensionMaster = New dPensionMaster()
             Return oPensionMaster.GetPPONo(AutoNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPPONo", gModuleName)
+            Throw LANVOVEXError(ex, "GetPPONo", gModuleName)
         End Try
     End Function
 

@@ -114,7 +114,7 @@ Public Class bPhotoSignUploadReq
                 EntryNode = IIf(IsDBNull(oRow("EntryNode")), 0, oRow("EntryNode"))
             End With
         Catch objExcptn
-            Throw VSTLError(objExcptn, "FillProperties", gModuleName)
+            Throw LANVOVEXError(objExcptn, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -134,7 +134,7 @@ Public Class bPhotoSignUploadReq
                 .Rows(0)("EntryNode") = EntryNode
             End With
         Catch objExcptn
-            Throw VSTLError(objExcptn, "FillRs", gModuleName)
+            Throw LANVOVEXError(objExcptn, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -151,7 +151,7 @@ Public Class bPhotoSignUploadReq
             End If
             objData = Nothing
         Catch objExcptn
-            Throw VSTLError(objExcptn, "GetRecord", gModuleName)
+            Throw LANVOVEXError(objExcptn, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef UpdateMode As Enums.EnumClass.DataUpdateEnum) As Boolean
@@ -173,7 +173,7 @@ Public Class bPhotoSignUploadReq
             End If
             InsertUpdateRecord = blnSuccess
         Catch objExcptn
-            Throw VSTLError(objExcptn, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(objExcptn, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 End Class

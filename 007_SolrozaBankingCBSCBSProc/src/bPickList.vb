@@ -13,7 +13,7 @@ Public Class bPickList
             objData = New Solroza.Banking.CBS.CBSData.dPickList
             Return objData.GetData(sQuery)
         Catch excp As Exception
-            VSTLError(excp, "GetRecord", g_modName)
+            LANVOVEXError(excp, "GetRecord", g_modName)
             Return Nothing
         End Try
 

@@ -598,7 +598,7 @@ Public Class bPointerTransactions
         Catch ex As Exception
             ' Every exception is rethrown wrapped with the method and module names. The same
             ' pattern is used in the other methods that have a Try block.
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -640,7 +640,7 @@ Public Class bPointerTransactions
             If blnSuccess Then FillProperties()
             InsertUpdateRecord = blnSuccess
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -658,7 +658,7 @@ Public Class bPointerTransactions
         Try
             Return objData.UpdateCreditAmount(pAutoNo, pTrnDate, pBranchCode, pCrAmount)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateCreditAmount", g_modName)
+            Throw LANVOVEXError(ex, "UpdateCreditAmount", g_modName)
         End Try
     End Function
 
@@ -667,7 +667,7 @@ Public Class bPointerTransactions
             Dim objData As New dPointerTransactions
             Return objData.GetListToCancellEntries(pInd, pBranchCode, pAcno, pAmount, pTrnDate, pCrDr, pSendToGateway)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToCancellEntries", g_modName)
+            Throw LANVOVEXError(ex, "GetListToCancellEntries", g_modName)
         End Try
     End Function
 
@@ -676,7 +676,7 @@ Public Class bPointerTransactions
         Try
             Return objData.UpdateGatewayStatus(pInd, pAutoNo, pTrnDate, pBranchCode, pCancelAuto, pCancelDate, pUpdateStatus)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateGatewayStatus", g_modName)
+            Throw LANVOVEXError(ex, "UpdateGatewayStatus", g_modName)
         End Try
     End Function
 
@@ -689,7 +689,7 @@ Public Class bPointerTransactions
         Try
             Return objData.GetNextBrRunningNo(pBranchCode, pblnUpdateBrRunNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextBrRunningNo", g_modName)
+            Throw LANVOVEXError(ex, "GetNextBrRunningNo", g_modName)
         End Try
     End Function
 
@@ -796,7 +796,7 @@ Public Class bPointerTransactions
 
             GenerateSplitEntries = objData.InsertUpdateRecord(rsOrgData)
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateSplitEntries", g_modName)
+            Throw LANVOVEXError(ex, "GenerateSplitEntries", g_modName)
         End Try
     End Function
 
@@ -805,7 +805,7 @@ Public Class bPointerTransactions
         Try
             Return objData.GetListToSplitEntries(pBranchCode, pAcno, pAmount, pTrnDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToSplitEntries", g_modName)
+            Throw LANVOVEXError(ex, "GetListToSplitEntries", g_modName)
         End Try
     End Function
 
@@ -814,7 +814,7 @@ Public Class bPointerTransactions
         Try
             Return objData.MarkStatus(pAutoNo, pTrnDate, pBranchCode, pStatus, Indicator)
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkStatus", g_modName)
+            Throw LANVOVEXError(ex, "MarkStatus", g_modName)
         End Try
     End Function
 

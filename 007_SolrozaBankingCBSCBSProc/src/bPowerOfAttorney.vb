@@ -145,7 +145,7 @@ Public Class bPowerOfAttorney : Inherits BusinessCommon
 			EffectiveDate = dr.Item("EffectiveDate").ToString()
 			Status = Val(dr.Item("Status") & "")
 		Catch ex As Exception
-			Throw VSTLError(ex, "FillProperties", g_modName)
+			Throw LANVOVEXError(ex, "FillProperties", g_modName)
 		End Try
 	End Sub
 	Private Sub FillRs()
@@ -166,7 +166,7 @@ Public Class bPowerOfAttorney : Inherits BusinessCommon
 			dr.Item("EffectiveDate") = FormatDateForDB(EffectiveDate)
 			dr.Item("Status") = Status
 		Catch ex As Exception
-			Throw VSTLError(ex, "FillRs", g_modName)
+			Throw LANVOVEXError(ex, "FillRs", g_modName)
 		End Try
 	End Sub
 
@@ -182,7 +182,7 @@ Public Class bPowerOfAttorney : Inherits BusinessCommon
 				End If
 			End With
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetRecord", g_modName)
+			Throw LANVOVEXError(ex, "GetRecord", g_modName)
 		End Try
 	End Function
 
@@ -205,7 +205,7 @@ Public Class bPowerOfAttorney : Inherits BusinessCommon
 				FillProperties()
 			End With
 		Catch ex As Exception
-			Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+			Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
 		End Try
 	End Function
 #End Region
@@ -218,7 +218,7 @@ Public Class bPowerOfAttorney : Inherits BusinessCommon
 				GetList = o
 			End With
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetList", g_modName)
+			Throw LANVOVEXError(ex, "GetList", g_modName)
 		End Try
 	End Function
 
@@ -227,7 +227,7 @@ Public Class bPowerOfAttorney : Inherits BusinessCommon
 		Try
 			Return New dPowerOfAttorney().RemoveContents(AcnoID)
 		Catch ex As Exception
-			Throw VSTLError(ex, "RemoveContents", g_modName)
+			Throw LANVOVEXError(ex, "RemoveContents", g_modName)
 		End Try
 	End Function
 
@@ -238,7 +238,7 @@ Public Class bPowerOfAttorney : Inherits BusinessCommon
 				DeleteRecord = .DeleteRecord(pBranchCode, lgAuto)
 			End With
 		Catch ex As Exception
-			Throw VSTLError(ex, "DeleteRecord", g_modName)
+			Throw LANVOVEXError(ex, "DeleteRecord", g_modName)
 		End Try
 	End Function
 
@@ -281,7 +281,7 @@ Public Class bPowerOfAttorney : Inherits BusinessCommon
 				End If
 			End With
 		Catch ex As Exception
-			Throw VSTLError(ex, "ReversePowerOfAttorney", g_modName)
+			Throw LANVOVEXError(ex, "ReversePowerOfAttorney", g_modName)
 		End Try
 	End Function
 
@@ -293,7 +293,7 @@ Public Class bPowerOfAttorney : Inherits BusinessCommon
 				GetValidPOAList = rsList
 			End With
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetValidPOAList", g_modName)
+			Throw LANVOVEXError(ex, "GetValidPOAList", g_modName)
 		End Try
 	End Function
 End Class

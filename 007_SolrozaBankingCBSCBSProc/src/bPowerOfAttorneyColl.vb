@@ -71,7 +71,7 @@ Partial Public Class bPowerOfAttorneyColl
             mcolPowerOfAttorney.Add(objNewMember, CStr(intCount))
             Add = True
         Catch ex As Exception
-            Throw VSTLError(ex, "Add", g_modName)
+            Throw LANVOVEXError(ex, "Add", g_modName)
         End Try
     End Function
 
@@ -99,7 +99,7 @@ Partial Public Class bPowerOfAttorneyColl
             ' FillCollection splits on.
             FillCollection(GetStrings(objPowerOfAttorney.GetList(pAcNo), "^", "|"))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecords", g_modName)
+            Throw LANVOVEXError(ex, "GetRecords", g_modName)
         Finally
             objPowerOfAttorney = Nothing
         End Try
@@ -134,7 +134,7 @@ Partial Public Class bPowerOfAttorneyColl
                 blnSuccess = Add(Val(curVals(1)), CInt(Val(curVals(2))), CDbl(curVals(3)), curVals(0), Val(curVals(4)), curVals(5), curVals(6), CShort(Val(curVals(7))), curVals(8))
             Next
         Catch ex As Exception
-            Throw VSTLError(ex, "FillCollection", g_modName)
+            Throw LANVOVEXError(ex, "FillCollection", g_modName)
         End Try
     End Sub
 
@@ -151,7 +151,7 @@ Partial Public Class bPowerOfAttorneyColl
                 Next
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveContents", g_modName)
+            Throw LANVOVEXError(ex, "RemoveContents", g_modName)
         End Try
     End Sub
 
@@ -285,7 +285,7 @@ Partial Public Class bPowerOfAttorneyColl
             ' set, so a retry still records changes.
             RecordChanges = False
         Catch ex As Exception
-            Throw VSTLError(ex, "Save", g_modName)
+            Throw LANVOVEXError(ex, "Save", g_modName)
         Finally
             objNewPowerOfAttorney = Nothing
             objPowerOfAttorneyOrig = Nothing

@@ -58,7 +58,7 @@ Public Class bPowerOfAttorneyPhotoSign
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     Private Sub FillRs()
@@ -87,7 +87,7 @@ Public Class bPowerOfAttorneyPhotoSign
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     Public Function GetRecord(ByVal AutoNo As Integer) As Boolean
@@ -104,7 +104,7 @@ Public Class bPowerOfAttorneyPhotoSign
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -123,7 +123,7 @@ Public Class bPowerOfAttorneyPhotoSign
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByPowerOfAttorneyAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByPowerOfAttorneyAuto", gModuleName)
         End Try
     End Function
 
@@ -132,7 +132,7 @@ Public Class bPowerOfAttorneyPhotoSign
         Try
             rsTemp = New dPowerOfAttorneyPhotoSign().GetUnAuthorisedList(pBranchCode, pSpr)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedList", gModuleName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedList", gModuleName)
         End Try
         Return rsTemp
     End Function
@@ -175,7 +175,7 @@ Public Class bPowerOfAttorneyPhotoSign
                 FillProperties()
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     Public Function IsValid() As Boolean
@@ -184,7 +184,7 @@ Public Class bPowerOfAttorneyPhotoSign
             If PowerOfAttorneyAuto <= 0 Then ErrorStr = "PowerOfAttorney auto is required." : Return False
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         End Try
     End Function
 
@@ -215,7 +215,7 @@ Public Class bPowerOfAttorneyPhotoSign
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "Pass", gModuleName)
+            Throw LANVOVEXError(ex, "Pass", gModuleName)
         End Try
     End Function
     Public Function Reject(ByVal pAuto As Integer, ByVal pSpr As Integer, ByVal pAuthoDate As Object, ByVal pAuthoNode As Integer) As Boolean
@@ -249,7 +249,7 @@ Public Class bPowerOfAttorneyPhotoSign
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "Reject", gModuleName)
+            Throw LANVOVEXError(ex, "Reject", gModuleName)
         End Try
     End Function
 
@@ -257,7 +257,7 @@ Public Class bPowerOfAttorneyPhotoSign
         Try
             Return New dPowerOfAttorneyPhotoSign().GetPhotoSignByAcNo(pAcNo, pWDate, pLimit)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPhotoSignByAcNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetPhotoSignByAcNo", gModuleName)
         End Try
     End Function
 End Class

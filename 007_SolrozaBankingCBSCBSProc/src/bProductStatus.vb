@@ -6,7 +6,7 @@ Option Explicit On
 ''' InsertUpdateRecord writes them back.
 ''' </summary>
 Public Class bProductStatus
-	Inherits CBSProc.BusinessCommon
+	Inherits Solroza.Banking.CBS.CBSProc.BusinessCommon
 	
 	Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bProductStatus"
 	'default property values
@@ -133,7 +133,7 @@ Public Class bProductStatus
             DayBeginDate = IIf(IsDBNull(rsMain.Rows(0).Item("DayBeginDate").Value), DBNull.Value, rsMain.Rows(0).Item("DayBeginDate").Value)
             DayBeginUserID = IIf(IsDBNull(rsMain.Rows(0).Item("DayBeginUserID").Value), "", rsMain.Rows(0).Item("DayBeginUserID").Value)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -158,7 +158,7 @@ Public Class bProductStatus
             dr.Item("DayBeginDate").Value = DayBeginDate
             dr.Item("DayBeginUserID").Value = IIf(DayBeginUserID = "", DBNull.Value, DayBeginUserID)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -183,7 +183,7 @@ Public Class bProductStatus
             Return bRet
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             ds = Nothing
         End Try
@@ -206,7 +206,7 @@ Public Class bProductStatus
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             mData = Nothing
         End Try

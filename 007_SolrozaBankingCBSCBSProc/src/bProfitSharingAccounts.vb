@@ -88,7 +88,7 @@ Public Class bProfitSharingAccounts
                 mvarStatus = CShort(IIf(IsDBNull(.Rows(0).Item("status")), 0, .Rows(0).Item("status")))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -104,7 +104,7 @@ Public Class bProfitSharingAccounts
                 .Rows(0).Item("status") = Status
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -131,7 +131,7 @@ Public Class bProfitSharingAccounts
                 End With
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -150,7 +150,7 @@ Public Class bProfitSharingAccounts
             End If
             dProfitSharingAccounts = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -194,7 +194,7 @@ Public Class bProfitSharingAccounts
             End If
             InsertUpdateRecord = bOk
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -214,7 +214,7 @@ Public Class bProfitSharingAccounts
             End If
             dProfitSharingAccounts = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         End Try
     End Function
 
@@ -272,7 +272,7 @@ Public Class bProfitSharingAccounts
 
             rsTemp = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", g_modName)
+            Throw LANVOVEXError(ex, "RecordChanges", g_modName)
         End Try
     End Sub
 
@@ -284,7 +284,7 @@ Public Class bProfitSharingAccounts
         Try
             DeleteRecord = dProfitSharingAccounts.DeleteRecord(pAcNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteRecord", g_modName)
+            Throw LANVOVEXError(ex, "DeleteRecord", g_modName)
         End Try
     End Function
 
@@ -304,7 +304,7 @@ Public Class bProfitSharingAccounts
             End If
             dProfitSharingAccounts = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetProfitSharingCodeList", g_modName)
+            Throw LANVOVEXError(ex, "GetProfitSharingCodeList", g_modName)
         End Try
     End Function
 

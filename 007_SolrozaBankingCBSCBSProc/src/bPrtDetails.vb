@@ -314,7 +314,7 @@ Public Class bPrtDetails
         Try
             ' Needs at least one row in rsMain and reads only the first one. A NULL column becomes
             ' 0 or "". A stored number outside the Short range makes CType throw, and the error is
-            ' rethrown through VSTLError.
+            ' rethrown through LANVOVEXError.
             Code = CType(IIf(IsDBNull(rsMain.Rows(0)("Code")), 0, rsMain.Rows(0)("Code")), Integer)
             PrtType = CType(IIf(IsDBNull(rsMain.Rows(0)("PrtType")), 0, rsMain.Rows(0)("PrtType")), Short)
             PrtName = CType(IIf(IsDBNull(rsMain.Rows(0)("PrtName")), "", rsMain.Rows(0)("PrtName")), String)
@@ -343,7 +343,7 @@ Public Class bPrtDetails
             Remark = CType(IIf(IsDBNull(rsMain.Rows(0)("Remark")), "", rsMain.Rows(0)("Remark")), String)
 
         Catch ex As Exception
-            Throw VSTLError(ex, conMethodName, g_modName)
+            Throw LANVOVEXError(ex, conMethodName, g_modName)
         End Try
     End Sub
 
@@ -384,7 +384,7 @@ Public Class bPrtDetails
             dr("Remark") = IIf(Remark = "", DBNull.Value, Remark)
 
         Catch ex As Exception
-            Throw VSTLError(ex, conMethodName, g_modName)
+            Throw LANVOVEXError(ex, conMethodName, g_modName)
         End Try
     End Sub
 
@@ -409,7 +409,7 @@ Public Class bPrtDetails
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, conMethodName, g_modName)
+            Throw LANVOVEXError(ex, conMethodName, g_modName)
         Finally
             dataLayer = Nothing
         End Try
@@ -434,7 +434,7 @@ Public Class bPrtDetails
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, conMethodName, g_modName)
+            Throw LANVOVEXError(ex, conMethodName, g_modName)
         Finally
             dataLayer = Nothing
         End Try
@@ -481,7 +481,7 @@ Public Class bPrtDetails
             'Free the variables
             dataLayer = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, conMethodName, g_modName)
+            Throw LANVOVEXError(ex, conMethodName, g_modName)
         Finally
             dataLayer = Nothing
         End Try
@@ -775,7 +775,7 @@ Public Class bPrtDetails
             End With 'With Rsmain
 
         Catch ex As Exception
-            Throw VSTLError(ex, mModName, g_modName)
+            Throw LANVOVEXError(ex, mModName, g_modName)
         End Try
     End Sub
 
@@ -808,7 +808,7 @@ Public Class bPrtDetails
                 Return Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, conMethodName, g_modName)
+            Throw LANVOVEXError(ex, conMethodName, g_modName)
         Finally
             ' Clearing the locals here does not affect the table already returned, because the
             ' Return value is taken before Finally runs.
@@ -933,7 +933,7 @@ Public Class bPrtDetails
             Return rsTrans.GetRecordsetByQuery(mSql)
 
         Catch ex As Exception
-            Throw VSTLError(ex, conMethodName, g_modName)
+            Throw LANVOVEXError(ex, conMethodName, g_modName)
         Finally
             rsTrans = Nothing
 

@@ -170,7 +170,7 @@ Public Class bQISTransaction
                 Authorised = IIf(IsDBNull(.Item("Authorised")), 0, .Item("Authorised"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -199,7 +199,7 @@ Public Class bQISTransaction
                 drNew.Item("Authorised") = Authorised
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -218,7 +218,7 @@ Public Class bQISTransaction
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -253,7 +253,7 @@ Public Class bQISTransaction
             FillRs()
             InsertUpdateRecord = dTemp.InsertUpdateRecord(rsMain)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             ' The loaded row is dropped after every save. A later update without a fresh GetRecord
             ' takes the add-new path.
@@ -277,7 +277,7 @@ Public Class bQISTransaction
             vQtr = GetQtrDate(vDt)
             dtRecord = dTemp.GetListForTransaction(dblAcNo, vQtr)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForTransaction", g_modName)
+            Throw LANVOVEXError(ex, "GetListForTransaction", g_modName)
         Finally
             dTemp = Nothing
         End Try
@@ -326,7 +326,7 @@ Public Class bQISTransaction
                 GetQtrDate = .YearEndDate
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "GetQtrDate", g_modName)
+            Throw LANVOVEXError(ex, "GetQtrDate", g_modName)
         End Try
     End Function
 
@@ -339,7 +339,7 @@ Public Class bQISTransaction
             dTemp = New dQISTransaction
             rsTemp = dTemp.GetListForAuthorisation(lngBranchcode, pSpr)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthorisation", g_modName)
+            Throw LANVOVEXError(ex, "GetListForAuthorisation", g_modName)
         End Try
         Return rsTemp
     End Function
@@ -370,7 +370,7 @@ Public Class bQISTransaction
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "PassReject", g_modName)
+            Throw LANVOVEXError(ex, "PassReject", g_modName)
         End Try
     End Function
 

@@ -415,7 +415,7 @@ Public Class bQuestionMapping
 				authorised = IIf(IsDBNull(.Item("authorised")), 0, .Item("authorised"))
 				status = IIf(IsDBNull(.Item("status")), 0, .Item("status"))
 			Catch ex As Exception
-				Throw VSTLError(ex, "FillProperties", gModuleName)
+				Throw LANVOVEXError(ex, "FillProperties", gModuleName)
 			End Try
 		End With
 
@@ -464,7 +464,7 @@ Public Class bQuestionMapping
 				.Item("status") = IIf(status = 0, DBNull.Value, status)
 			End With
 		Catch ex As Exception
-			Throw VSTLError(ex, "FillRs", gModuleName)
+			Throw LANVOVEXError(ex, "FillRs", gModuleName)
 		End Try
 	End Sub
 	''' <summary>
@@ -481,7 +481,7 @@ Public Class bQuestionMapping
 			FillProperties()
 			Return True
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetRecord", gModuleName)
+			Throw LANVOVEXError(ex, "GetRecord", gModuleName)
 		End Try
 	End Function
 
@@ -510,7 +510,7 @@ Public Class bQuestionMapping
 				FillProperties()
 			End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+			Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 		End Try
 	End Function
 
@@ -525,7 +525,7 @@ Public Class bQuestionMapping
            Try
                rsTemp = ObjData.GetList(mBrGrade)
            Catch ex As Exception
-               Throw VSTLError(ex, "GetList", gModuleName)
+               Throw LANVOVEXError(ex, "GetList", gModuleName)
            End Try
            Return rsTemp
        End Function

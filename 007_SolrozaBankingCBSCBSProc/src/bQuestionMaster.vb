@@ -123,7 +123,7 @@ Public Class bQuestionMaster
     ''' Only the first row is read, and nothing changes when rsMain is Nothing. NULL numbers
     ''' become 0 and NULL text becomes an empty string. A value outside the Short range for
     ''' QuesType, Authorised, status, nature or Periodindays raises an overflow that is rethrown
-    ''' through VSTLError.
+    ''' through LANVOVEXError.
     ''' </summary>
     Private Sub FillProperties()
         If Not rsMain Is Nothing Then
@@ -141,7 +141,7 @@ Public Class bQuestionMaster
                     Periodindays = IIf(IsDBNull(.Item("Periodindays")), 0, .Item("Periodindays"))
                     DaysDescr = IIf(IsDBNull(.Item("DaysDescr")), "", .Item("DaysDescr"))
                 Catch ex As Exception
-                    Throw VSTLError(ex, "FillProperties", gModuleName)
+                    Throw LANVOVEXError(ex, "FillProperties", gModuleName)
                 End Try
             End With
         End If
@@ -168,12 +168,12 @@ Public Class bQuestionMaster
                 .Item("DaysDescr") = IIf(DaysDescr = "", DBNull.Value, DaysDescr)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     ''' <summary>
     ''' A False result with strError set means there is no row for pCode. Exceptions are wrapped
-    ''' by VSTLError and rethrown instead of returning False.
+    ''' by LANVOVEXError and rethrown instead of returning False.
     ''' </summary>
     Public Function GetRecord(ByVal pCode As Integer) As Boolean
         Try
@@ -185,7 +185,7 @@ Public Class bQuestionMaster
             FillProperties()
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -212,7 +212,7 @@ Public Class bQuestionMaster
             ' with the saved row.
             If bResult = True Then FillProperties()
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
         Return bResult
     End Function
@@ -221,7 +221,7 @@ Public Class bQuestionMaster
         Try
             Rslist = ObjData.GetList()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
         Return Rslist
     End Function

@@ -189,7 +189,7 @@ Public Class bRATINGREVISION
             With rsMain.Rows(0)
                 ' IIf evaluates both branches and returns Object. With Option Strict Off, each
                 ' assignment converts at run time, so a column value outside the property's type
-                ' (such as a STATUS above Short's range) throws and is rethrown through VSTLError.
+                ' (such as a STATUS above Short's range) throws and is rethrown through LANVOVEXError.
                 CBSACNO = IIf(IsDBNull(.Item("CBSACNO")) = True, 0, .Item("CBSACNO"))
                 APPROVALDATE = IIf(IsDBNull(.Item("APPROVALDATE")) = True, DBNull.Value, .Item("APPROVALDATE"))
                 Code = IIf(IsDBNull(.Item("Code")) = True, 0, .Item("Code"))
@@ -210,7 +210,7 @@ Public Class bRATINGREVISION
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
 
         End Try
     End Sub
@@ -251,7 +251,7 @@ Public Class bRATINGREVISION
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
 
         End Try
     End Sub
@@ -276,7 +276,7 @@ Public Class bRATINGREVISION
             End If
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
 
         End Try
 
@@ -317,7 +317,7 @@ Public Class bRATINGREVISION
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 
         End Try
 
@@ -341,7 +341,7 @@ Public Class bRATINGREVISION
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
 
     End Function

@@ -339,7 +339,7 @@ Public Class bRDAgent
             rsTmp = Nothing
             Exit Sub
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -380,7 +380,7 @@ Public Class bRDAgent
             rsTmp = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         Finally
             objFn = Nothing
         End Try
@@ -424,7 +424,7 @@ Public Class bRDAgent
             End If
             GetRecord = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             objRDAgent = Nothing
         End Try
@@ -461,7 +461,7 @@ Public Class bRDAgent
             Return blnResult
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             objRDAgent = Nothing
         End Try
@@ -476,7 +476,7 @@ Public Class bRDAgent
             Return objRDAgent.GetList(pBranchCode, pGetCondition)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         End Try
 
     End Function
@@ -579,7 +579,7 @@ Public Class bRDAgent
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
         Finally
             objClsAccounts = Nothing
             objRDAgent = Nothing
@@ -596,7 +596,7 @@ Public Class bRDAgent
             Return objRDAgent.GetUnAuthorisedList(pBranchCode, pGetCondition, pSpr)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedList", g_modName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedList", g_modName)
         End Try
     End Function
 
@@ -643,7 +643,7 @@ Public Class bRDAgent
             objRDAgent = Nothing
             mvarIsForPassReject = False
         Catch ex As Exception
-            Throw VSTLError(ex, "PassReject", g_modName)
+            Throw LANVOVEXError(ex, "PassReject", g_modName)
         End Try
     End Function
 
@@ -720,7 +720,7 @@ Public Class bRDAgent
             objRunNo = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "StoreToHistory", g_modName)
+            Throw LANVOVEXError(ex, "StoreToHistory", g_modName)
         End Try
 
     End Function
@@ -756,7 +756,7 @@ Public Class bRDAgent
             rsHistory = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RestoreOldValuesOnReject", g_modName)
+            Throw LANVOVEXError(ex, "RestoreOldValuesOnReject", g_modName)
         End Try
     End Function
     Function AutoNo(ByVal branchcode As Integer) As Integer
@@ -764,7 +764,7 @@ Public Class bRDAgent
         Try
             Return objdRDAgent.GetAutoNo(branchcode)
         Catch ex As Exception
-            Throw VSTLError(ex, "AutoNo", g_modName)
+            Throw LANVOVEXError(ex, "AutoNo", g_modName)
         Finally
             objdRDAgent = Nothing
         End Try
@@ -778,7 +778,7 @@ Public Class bRDAgent
             dtblGetGridList = objdGetGridList.GetGridList(branchcode)
             Return dtblGetGridList
         Catch ex As Exception
-            Throw VSTLError(ex, "GetGridList", g_modName)
+            Throw LANVOVEXError(ex, "GetGridList", g_modName)
         Finally
             dtblGetGridList = Nothing
             objdGetGridList = Nothing
@@ -791,7 +791,7 @@ Public Class bRDAgent
             strGetOnlyAccName = objdRDAgent.GetOnlyAccName(pAccountNumber)
             Return strGetOnlyAccName
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOnlyName", g_modName)
+            Throw LANVOVEXError(ex, "GetOnlyName", g_modName)
         Finally
             objdRDAgent = Nothing
         End Try
@@ -803,7 +803,7 @@ Public Class bRDAgent
             strGetOnlyAccNameFD = objdRDAgent.GetOnlyAccNameFD(pAccountNumber)
             Return strGetOnlyAccNameFD
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOnlyName", g_modName)
+            Throw LANVOVEXError(ex, "GetOnlyName", g_modName)
         Finally
             objdRDAgent = Nothing
         End Try
@@ -815,7 +815,7 @@ Public Class bRDAgent
             strGetOnlyAccName = objdRDAgent.GetOnlyAccNameComm(pAccountNumber)
             Return strGetOnlyAccName
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOnlyName", g_modName)
+            Throw LANVOVEXError(ex, "GetOnlyName", g_modName)
         Finally
             objdRDAgent = Nothing
         End Try
@@ -830,7 +830,7 @@ Public Class bRDAgent
             Return objRDAgent.GetListMergeCodeName(pBranchCode, pGetCondition)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListMergeCodeName", g_modName)
+            Throw LANVOVEXError(ex, "GetListMergeCodeName", g_modName)
         End Try
 
     End Function
@@ -844,7 +844,7 @@ Public Class bRDAgent
             Return objRDAgent.IsLoginIdExists(pBranchCode, pAgentCode, pLoginId)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsLoginIdExists", g_modName)
+            Throw LANVOVEXError(ex, "IsLoginIdExists", g_modName)
         End Try
     End Function
     Public Function GetRecordByLoginId(ByVal pLoginId As String, ByVal pPassword As String) As Boolean
@@ -868,7 +868,7 @@ Public Class bRDAgent
             End If
             GetRecordByLoginId = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByLoginId", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordByLoginId", g_modName)
         Finally
             objRDAgent = Nothing
         End Try
@@ -892,7 +892,7 @@ Public Class bRDAgent
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAgentDetail", g_modName)
+            Throw LANVOVEXError(ex, "GetAgentDetail", g_modName)
         Finally
             If dtUser IsNot Nothing Then dtUser.Rows.Clear()
             If dtUser IsNot Nothing Then dtUser.Dispose()
@@ -909,7 +909,7 @@ Public Class bRDAgent
             objRDAgent = New dRDAgent
             Return objRDAgent.GetAllAgent()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAllAgent", g_modName)
+            Throw LANVOVEXError(ex, "GetAllAgent", g_modName)
         End Try
     End Function
 

@@ -3,7 +3,7 @@ Imports Solroza.Banking.CBS.CBSData
 Imports Solroza.Banking.CBS.Enums
 ''' <summary>
 ''' Same calls as bMenuList plus GetMenuByParentID, all backed by dRM_menulist_net. Failures are
-''' rethrown through VSTLError with the method and module name.
+''' rethrown through LANVOVEXError with the method and module name.
 ''' </summary>
 Public Class bRM_menulist_net
     Inherits BusinessCommon
@@ -20,7 +20,7 @@ Public Class bRM_menulist_net
             GetAllMenus = objMenuList.GetAllMenus(iUserLevel, pBrType, blnSystemLock)
             objMenuList = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAllMenus", g_modName)
+            Throw LANVOVEXError(ex, "GetAllMenus", g_modName)
         End Try
     End Function
 
@@ -30,7 +30,7 @@ Public Class bRM_menulist_net
             GetMenu = objMenuList.GetMenu(MenuID)
             objMenuList = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMenu", g_modName)
+            Throw LANVOVEXError(ex, "GetMenu", g_modName)
         End Try
     End Function
 
@@ -43,7 +43,7 @@ Public Class bRM_menulist_net
             GetMenuByParentID = objMenuList.GetMenuByParentID(ParentCode)
             objMenuList = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMenuByParentID", g_modName)
+            Throw LANVOVEXError(ex, "GetMenuByParentID", g_modName)
         End Try
     End Function
 
@@ -59,7 +59,7 @@ Public Class bRM_menulist_net
             objMenuList = New dRM_menulist_net
             UpdateMenuRights = objMenuList.InsertUpdateRecord(rs)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateMenuRights", g_modName)
+            Throw LANVOVEXError(ex, "UpdateMenuRights", g_modName)
         Finally
             objMenuList = Nothing
         End Try
@@ -75,7 +75,7 @@ Public Class bRM_menulist_net
             objMenuList = New dRM_menulist_net
             IsFunctionAllow = objMenuList.IsFunctionAllow(pUserLvl, pProgId)
         Catch ex As Exception
-            Throw VSTLError(ex, "IsFunctionAllow", g_modName)
+            Throw LANVOVEXError(ex, "IsFunctionAllow", g_modName)
         Finally
             objMenuList = Nothing
         End Try

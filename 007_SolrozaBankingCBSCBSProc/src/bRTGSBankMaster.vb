@@ -6,12 +6,12 @@ Imports Solroza.Banking.CBS.CBSData
 ''' Business object for one bank master row, keyed by BankCode. Load methods read the first row of
 ''' the returned table into the properties. InsertUpdateRecord writes them back through
 ''' dRTGSBankMaster. Validation failures return False with ErrorStr set; any other exception is
-''' rethrown wrapped by VSTLError.
+''' rethrown wrapped by LANVOVEXError.
 ''' </summary>
 Public Class bRTGSBankMaster
     Inherits BusinessCommon
     ''' <summary>
-    ''' Passed to VSTLError so wrapped exceptions name this class.
+    ''' Passed to LANVOVEXError so wrapped exceptions name this class.
     ''' </summary>
     Const gModuleName = "Solroza.Banking.CBS.CBSProc.bRTGSBankMaster"
 
@@ -166,7 +166,7 @@ Public Class bRTGSBankMaster
                 contact3 = CStr(IIf(IsDBNull(.Item("contact3")) = True, "", .Item("contact3")))
             End With
         Catch excp As Exception
-            Throw VSTLError(excp, "FillProperties", gModuleName)
+            Throw LANVOVEXError(excp, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -195,7 +195,7 @@ Public Class bRTGSBankMaster
                 .Item("contact3") = contact3
             End With
         Catch excp As Exception
-            Throw VSTLError(excp, "FillRs", gModuleName)
+            Throw LANVOVEXError(excp, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -219,7 +219,7 @@ Public Class bRTGSBankMaster
                 GetRecord = False
             End If
         Catch excp As Exception
-            Throw VSTLError(excp, "GetRecord", gModuleName)
+            Throw LANVOVEXError(excp, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -278,7 +278,7 @@ Public Class bRTGSBankMaster
             DBMain = Nothing
             InsertUpdateRecord = True
         Catch excp As Exception
-            Throw VSTLError(excp, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(excp, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -386,7 +386,7 @@ Public Class bRTGSBankMaster
 
             End With
         Catch excp As Exception
-            Throw VSTLError(excp, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(excp, "RecordChanges", gModuleName)
         End Try
     End Sub
 
@@ -398,7 +398,7 @@ Public Class bRTGSBankMaster
             Dim objDB As New dRTGSBankMaster
             GetList = objDB.GetList(intListOpt)
         Catch excp As Exception
-            Throw VSTLError(excp, "GetList", gModuleName)
+            Throw LANVOVEXError(excp, "GetList", gModuleName)
         End Try
 
     End Function
@@ -421,7 +421,7 @@ Public Class bRTGSBankMaster
                 GetRecordBankBrName = False
             End If
         Catch excp As Exception
-            Throw VSTLError(excp, "GetRecordBankBrName", gModuleName)
+            Throw LANVOVEXError(excp, "GetRecordBankBrName", gModuleName)
         Finally
             objDB = Nothing
         End Try
@@ -438,7 +438,7 @@ Public Class bRTGSBankMaster
             oDB = New dRTGSBankMaster
             BulkInsertRTGSMaster = oDB.BulkInsertRTGSMaster(dt, pTableName, pTruncateTable)
         Catch excp As Exception
-            Throw VSTLError(excp, "BulkInsertRTGSMaster", gModuleName)
+            Throw LANVOVEXError(excp, "BulkInsertRTGSMaster", gModuleName)
         Finally
             oDB = Nothing
         End Try
@@ -454,7 +454,7 @@ Public Class bRTGSBankMaster
             oDB = New dRTGSBankMaster
             BulkInsertRTGSMasterFinal = oDB.BulkInsertRTGSMasterFinal(pNotDelMaster)
         Catch excp As Exception
-            Throw VSTLError(excp, "BulkInsertRTGSMasterFinal", gModuleName)
+            Throw LANVOVEXError(excp, "BulkInsertRTGSMasterFinal", gModuleName)
         Finally
             oDB = Nothing
         End Try

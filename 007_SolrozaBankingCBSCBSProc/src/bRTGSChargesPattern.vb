@@ -107,7 +107,7 @@ Public Class bRTGSChargesPattern
 				Status = IIf(IsDBNull(.Rows(0)("Status")), 0, .Rows(0)("Status"))
 			End With
 		Catch ex As Exception
-			Throw VSTLError(ex, "FillProperties", gModuleName)
+			Throw LANVOVEXError(ex, "FillProperties", gModuleName)
 		End Try
 	End Sub
     ''' <summary>
@@ -128,7 +128,7 @@ Public Class bRTGSChargesPattern
                 .Item("EntryNode") = IIf(EntryNode = 0, DBNull.Value, EntryNode)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 	''' <summary>
@@ -149,7 +149,7 @@ Public Class bRTGSChargesPattern
 			
 			rsTemp = Nothing
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetRecord", gModuleName)
+			Throw LANVOVEXError(ex, "GetRecord", gModuleName)
 		End Try
     End Function
 
@@ -169,7 +169,7 @@ Public Class bRTGSChargesPattern
             InsertUpdateRecord = rsTemp.InsertUpdateRecord(rsMain)
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             rsTemp = Nothing
         End Try
@@ -185,7 +185,7 @@ Public Class bRTGSChargesPattern
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckRecord", gModuleName)
+            Throw LANVOVEXError(ex, "CheckRecord", gModuleName)
         Finally
             rsTemp = Nothing
         End Try
@@ -200,7 +200,7 @@ Public Class bRTGSChargesPattern
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteRecord", gModuleName)
+            Throw LANVOVEXError(ex, "DeleteRecord", gModuleName)
         Finally
             rsTemp = Nothing
         End Try

@@ -97,7 +97,7 @@ Partial Public Class bRTGSHolidayMaster
                 RTGSType = IIf(IsDBNull(.Rows(0)("RTGSType")), 0, .Rows(0)("RTGSType"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -118,7 +118,7 @@ Partial Public Class bRTGSHolidayMaster
                 .Rows(0)("RTGSType") = IIf(RTGSType = 0, DBNull.Value, RTGSType)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -136,7 +136,7 @@ Partial Public Class bRTGSHolidayMaster
 
             rsTemp = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -184,7 +184,7 @@ Partial Public Class bRTGSHolidayMaster
 
                 Exit Function
             Catch ex As Exception
-                Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+                Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
             End Try
         Finally
             rsTemp = Nothing
@@ -204,7 +204,7 @@ Partial Public Class bRTGSHolidayMaster
             DeleteRecord = False
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteRecord", gModuleName)
+            Throw LANVOVEXError(ex, "DeleteRecord", gModuleName)
         Finally
             rsTemp = Nothing
         End Try
@@ -250,7 +250,7 @@ Partial Public Class bRTGSHolidayMaster
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
 
     End Sub

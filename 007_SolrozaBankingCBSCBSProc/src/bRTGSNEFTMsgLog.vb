@@ -83,7 +83,7 @@ Public Class bRTGSNEFTMsgLog
                 Message = IIf(IsDBNull(clsRow("Message")), "", clsRow("Message"))
 
             Catch ex As Exception
-                Throw VSTLError(ex, "FillProperties", gModuleName)
+                Throw LANVOVEXError(ex, "FillProperties", gModuleName)
             End Try
         End If
     End Sub
@@ -100,7 +100,7 @@ Public Class bRTGSNEFTMsgLog
             clsRow("sourceType") = IIf(sourceType = 0, DBNull.Value, sourceType)
             clsRow("Message") = IIf(Message = "", DBNull.Value, Message)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -117,7 +117,7 @@ Public Class bRTGSNEFTMsgLog
             FillProperties()
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -148,7 +148,7 @@ Public Class bRTGSNEFTMsgLog
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
         Return IsSuccess
     End Function
@@ -159,7 +159,7 @@ Public Class bRTGSNEFTMsgLog
             pRs = objData.GetList()
             Return pRs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 End Class

@@ -755,7 +755,7 @@ Public Class bRTGSOutTransactions
             End With
             FillRecord = True
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -844,12 +844,12 @@ Public Class bRTGSOutTransactions
             End With
             FillProperties = True
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Function
     ''' <summary>
     ''' Loads one transfer by branch and reference number into dtMain. Returns False with ErrorStr
-    ''' set when no row comes back; data errors are rethrown through VSTLError.
+    ''' set when no row comes back; data errors are rethrown through LANVOVEXError.
     ''' </summary>
     Public Function GetRecord(ByVal pBranchCode As Integer, ByVal pBranchRefNo As Long) As Boolean
         Dim objData As dRTGSOutTransactions
@@ -864,7 +864,7 @@ Public Class bRTGSOutTransactions
             FillProperties()
             GetRecord = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -890,7 +890,7 @@ Public Class bRTGSOutTransactions
             RefAcName = IIf(IsDBNull(dtMain.Rows(0)("RefAcName")), "", dtMain.Rows(0)("RefAcName"))
             GetRecordForDisplay = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForDisplay", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordForDisplay", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -924,7 +924,7 @@ Public Class bRTGSOutTransactions
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -948,7 +948,7 @@ Public Class bRTGSOutTransactions
             ' of being cut.
             GetUTRNo = bankName + "H" & Right(mvarTrnDate.Year.ToString(), 2) & mvarTrnDate.DayOfYear.ToString.PadLeft(3, "0") & objData.NextNumber(RunningNumbersEnum.UTRNO_24).ToString.PadLeft(6, "0")
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
 
     End Function
@@ -1144,7 +1144,7 @@ Public Class bRTGSOutTransactions
                         ' indexed by DayOfWeek with Sunday at 0, so it needs an entry for every
                         ' day up to Saturday. Each entry is "start-end" in hours.minutes, such as
                         ' "9.00-16.30". A day index past the stored entries throws, and the error
-                        ' is rethrown through VSTLError.
+                        ' is rethrown through LANVOVEXError.
                         If splitTime(TrnDate.DayOfWeek).Trim <> "" Then
                             ' For both message types the first part is the window start and the
                             ' second part is the window end.
@@ -1240,7 +1240,7 @@ Public Class bRTGSOutTransactions
             IsValid = True
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         Finally
             objA = Nothing
             objRTGSOut = Nothing
@@ -1262,7 +1262,7 @@ Public Class bRTGSOutTransactions
             Dim objData As New dRTGSOutTransactions
             GetNextReferenceNumber = objData.GetNextReferenceNumber(pBranchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextReferenceNumber", gModuleName)
+            Throw LANVOVEXError(ex, "GetNextReferenceNumber", gModuleName)
         End Try
     End Function
     Public Function GetListForAuthoirsation(ByVal pTrnDate As Date, ByVal pBranchCode As Integer, Optional ByVal pSpr As Integer = 0) As DataTable
@@ -1270,7 +1270,7 @@ Public Class bRTGSOutTransactions
             Dim objData As New dRTGSOutTransactions
             GetListForAuthoirsation = objData.GetListForAuthoirsation(pTrnDate, pBranchCode, pSpr)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthorisation", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForAuthorisation", gModuleName)
         End Try
     End Function
     Public Function GetRecordsForMessages(ByVal MessageType As RTGSMessageType) As DataTable
@@ -1278,7 +1278,7 @@ Public Class bRTGSOutTransactions
             Dim objData As New dRTGSOutTransactions
             GetRecordsForMessages = objData.GetRecordsForMessages(MessageType)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordsForMessages", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordsForMessages", gModuleName)
         End Try
     End Function
 
@@ -1299,7 +1299,7 @@ Public Class bRTGSOutTransactions
             FillProperties()
             GetBranchRefNo = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBranchRefNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetBranchRefNo", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -1310,7 +1310,7 @@ Public Class bRTGSOutTransactions
         Try
             GetUnApprovedTransactions = objData.GetUnApprovedTransactions
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnApprovedTransactions", gModuleName)
+            Throw LANVOVEXError(ex, "GetUnApprovedTransactions", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -1323,7 +1323,7 @@ Public Class bRTGSOutTransactions
         Try
             GetReturnList = objData.GetReturnList(trnDate, RefNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetReturnList", gModuleName)
+            Throw LANVOVEXError(ex, "GetReturnList", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -1463,7 +1463,7 @@ Public Class bRTGSOutTransactions
 Last:
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "PassReject", gModuleName)
+            Throw LANVOVEXError(ex, "PassReject", gModuleName)
         Finally
             objData = Nothing
             objT = Nothing
@@ -1526,7 +1526,7 @@ Last:
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateChargesVouchers", gModuleName)
+            Throw LANVOVEXError(ex, "GenerateChargesVouchers", gModuleName)
         Finally
             objT = Nothing
             objPCh = Nothing
@@ -1559,7 +1559,7 @@ Last:
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "IsBalanceShort", gModuleName)
+            Throw LANVOVEXError(ex, "IsBalanceShort", gModuleName)
         Finally
             objAcc = Nothing
         End Try
@@ -1577,7 +1577,7 @@ Last:
             objList.DataBind()
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRemarkData", gModuleName)
+            Throw LANVOVEXError(ex, "GetRemarkData", gModuleName)
         Finally
             objData = Nothing
 
@@ -1589,7 +1589,7 @@ Last:
             GetOtherCustGLACNo = objData.GetOtherCustGLACNo
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOtherCustGLACNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetOtherCustGLACNo", gModuleName)
         Finally
             objData = Nothing
 
@@ -1602,7 +1602,7 @@ Last:
             GetRTGSMinimumAmount = objData.GetRTGSMinimumAmount
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRTGSMinimumAmount", gModuleName)
+            Throw LANVOVEXError(ex, "GetRTGSMinimumAmount", gModuleName)
         Finally
             objData = Nothing
 
@@ -1618,7 +1618,7 @@ Last:
         Try
             Return objData.GetRTGSParameter(pBranchCode, pWorkingDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRTGSParameter", gModuleName)
+            Throw LANVOVEXError(ex, "GetRTGSParameter", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -1629,7 +1629,7 @@ Last:
         Try
             GetRTGSType = objData.GetRTGSType(pBranchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRTGSType", gModuleName)
+            Throw LANVOVEXError(ex, "GetRTGSType", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -1639,7 +1639,7 @@ Last:
         Try
             GetChargesPattern = objData.GetChargesPattern(pChargesPattern)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetChargesPattern", gModuleName)
+            Throw LANVOVEXError(ex, "GetChargesPattern", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -1649,7 +1649,7 @@ Last:
         Try
             CheckRTGSHoliday = objData.CheckRTGSHoliday(pWorkingDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckRTGSHoliday", gModuleName)
+            Throw LANVOVEXError(ex, "CheckRTGSHoliday", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -1659,7 +1659,7 @@ Last:
         Try
             Return objData.ValidateChequeNumber(pAcNo, pChequeNo, BranchRefNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckRTGSHoliday", gModuleName)
+            Throw LANVOVEXError(ex, "CheckRTGSHoliday", gModuleName)
         Finally
             objData = Nothing
         End Try

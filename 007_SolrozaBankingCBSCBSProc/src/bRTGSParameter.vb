@@ -10,7 +10,7 @@ Public Class bRTGSParameter
 
 
     ''' <summary>
-    ''' Passed to VSTLError so that wrapped errors name this class.
+    ''' Passed to LANVOVEXError so that wrapped errors name this class.
     ''' </summary>
     Const gModuleName = "Solroza.Banking.CBS.CBSProc.bRTGSParameter"
 
@@ -254,7 +254,7 @@ Public Class bRTGSParameter
         Catch ex As Exception
             ' Each catch wraps the exception with the method name as a literal, so the name must
             ' be kept in step with the method if it is renamed.
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -296,7 +296,7 @@ Public Class bRTGSParameter
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -315,7 +315,7 @@ Public Class bRTGSParameter
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -341,7 +341,7 @@ Public Class bRTGSParameter
             Call FillRs()
             Return data.InsertUpdateRecord(rsMain)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -508,7 +508,7 @@ Public Class bRTGSParameter
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
     End Sub
 End Class

@@ -300,9 +300,9 @@ Public Class bRateApproval
 
             Return lReturn
         Catch ex As Exception
-            ' Every wrapper rethrows whatever VSTLError builds from the exception, the method
+            ' Every wrapper rethrows whatever LANVOVEXError builds from the exception, the method
             ' name and gModuleName, so callers see one error shape per method.
-            Throw VSTLError(ex, "GenerateRateChangeRequest", gModuleName)
+            Throw LANVOVEXError(ex, "GenerateRateChangeRequest", gModuleName)
         Finally
             obj = Nothing
         End Try
@@ -320,7 +320,7 @@ Public Class bRateApproval
 
             Return lReturn
         Catch ex As Exception
-            Throw VSTLError(ex, "ApproveRateChangeRequest", gModuleName)
+            Throw LANVOVEXError(ex, "ApproveRateChangeRequest", gModuleName)
         Finally
             obj = Nothing
         End Try
@@ -338,7 +338,7 @@ Public Class bRateApproval
 
             Return dtReturn
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRateApproveReqStatus", gModuleName)
+            Throw LANVOVEXError(ex, "GetRateApproveReqStatus", gModuleName)
         Finally
             obj = Nothing
         End Try
@@ -346,7 +346,7 @@ Public Class bRateApproval
     ''' <summary>
     ''' Only Rows(0) is read, so the caller must make sure dtMain has at least one row.
     ''' GetRecord does that before calling here. A missing column makes the indexer throw, which
-    ''' is rethrown through VSTLError.
+    ''' is rethrown through LANVOVEXError.
     ''' </summary>
     Private Sub FillProperties()
         Dim dt As DataTable, ex As Exception
@@ -386,7 +386,7 @@ Public Class bRateApproval
 
             dt = Nothing
         Catch ex
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -429,7 +429,7 @@ Public Class bRateApproval
             dr("AuthoTerminalId") = IIf(_AuthoTerminalId = 0, DBNull.Value, _AuthoTerminalId)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -461,7 +461,7 @@ Public Class bRateApproval
             ' is returned.
             InsertUpdateRecord = obj.InsertUpdateRecord(dtMain)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             obj = Nothing
         End Try
@@ -489,7 +489,7 @@ Public Class bRateApproval
                 GetRecord = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             obj = Nothing
         End Try
@@ -507,7 +507,7 @@ Public Class bRateApproval
 
             Return lReturn
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthorisation", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForAuthorisation", gModuleName)
         Finally
             obj = Nothing
         End Try
@@ -525,7 +525,7 @@ Public Class bRateApproval
 
             Return lReturn
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOperatorId", gModuleName)
+            Throw LANVOVEXError(ex, "GetOperatorId", gModuleName)
         Finally
             obj = Nothing
         End Try

@@ -232,7 +232,7 @@ Partial Public Class bRateMaster
 	Private Sub FillProperties()
 		Try
 			' At least one row must be loaded; an empty table fails here and the error
-			' surfaces wrapped by VSTLError.
+			' surfaces wrapped by LANVOVEXError.
 			Dim rsTmp As DataRow = rsMain.Rows(0)
 			With rsMain
 				BranchCode = CInt(IIf(IsDBNull(rsTmp("BranchCode")), 0, rsTmp("BranchCode")))
@@ -260,9 +260,9 @@ Partial Public Class bRateMaster
 				Auto_Renamed = CInt(IIf(IsDBNull(rsTmp("Auto")), 0, rsTmp("Auto")))
 			End With
 		Catch excp As Exception
-			' Failures are rethrown through VSTLError, tagged with the method and module
+			' Failures are rethrown through LANVOVEXError, tagged with the method and module
 			' names.
-			Throw VSTLError(excp, "FillProperties", g_modName)
+			Throw LANVOVEXError(excp, "FillProperties", g_modName)
 		End Try
 	End Sub
 	Private Sub FillRs()
@@ -298,7 +298,7 @@ Partial Public Class bRateMaster
 				rsTmp("Authorised").Value = IIf(Authorised = 0, System.DBNull.Value, Authorised)
 			End With
 		Catch excp As Exception
-			Throw VSTLError(excp, "FillRs", g_modName)
+			Throw LANVOVEXError(excp, "FillRs", g_modName)
 		End Try
 	End Sub
 	Private Sub RecordChanges()
@@ -315,7 +315,7 @@ Partial Public Class bRateMaster
 				obj = Nothing
 			End If
 		Catch excp As Exception
-			Throw VSTLError(excp, "RecordChanges", g_modName)
+			Throw LANVOVEXError(excp, "RecordChanges", g_modName)
 		End Try
 	End Sub
 	Public Function GetRecord(ByRef AccountID As Double) As Boolean
@@ -330,7 +330,7 @@ Partial Public Class bRateMaster
 				Return True
 			End If
 		Catch excp As Exception
-			Throw VSTLError(excp, "GetRecord", g_modName)
+			Throw LANVOVEXError(excp, "GetRecord", g_modName)
 		End Try
 	End Function
 	Public Function InsertUpdateRecord(ByRef UpdateMode As EnumClass.DataUpdateEnum) As Boolean
@@ -369,7 +369,7 @@ Partial Public Class bRateMaster
 			obj = Nothing
 			Return result
 		Catch excp As Exception
-			Throw VSTLError(excp, "InsertUpdateRecord", g_modName)
+			Throw LANVOVEXError(excp, "InsertUpdateRecord", g_modName)
 		End Try
 	End Function
 End Class

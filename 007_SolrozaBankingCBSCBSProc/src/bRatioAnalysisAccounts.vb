@@ -8,7 +8,7 @@ Imports System.Data.SqlClient
 Public Class bRatioAnalysisAccounts
     Inherits BusinessCommon
     ''' <summary>
-    ''' This module name is passed to VSTLError with each method name when an error is rethrown.
+    ''' This module name is passed to LANVOVEXError with each method name when an error is rethrown.
     ''' </summary>
     Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bRatioAnalysisAccounts"
 
@@ -77,7 +77,7 @@ Public Class bRatioAnalysisAccounts
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -91,7 +91,7 @@ Public Class bRatioAnalysisAccounts
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -116,7 +116,7 @@ Public Class bRatioAnalysisAccounts
                 End With
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -139,7 +139,7 @@ Public Class bRatioAnalysisAccounts
                 dataObj = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -165,7 +165,7 @@ Public Class bRatioAnalysisAccounts
             End If
             InsertUpdateRecord = isSaved
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -185,7 +185,7 @@ Public Class bRatioAnalysisAccounts
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         End Try
     End Function
 
@@ -200,7 +200,7 @@ Public Class bRatioAnalysisAccounts
             DeleteRecord = dataObj.DeleteRecord(pAcNo)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteRecord", g_modName)
+            Throw LANVOVEXError(ex, "DeleteRecord", g_modName)
         End Try
     End Function
 
@@ -218,7 +218,7 @@ Public Class bRatioAnalysisAccounts
                 Return Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRatioAnalysisCodeList", g_modName)
+            Throw LANVOVEXError(ex, "GetRatioAnalysisCodeList", g_modName)
         End Try
     End Function
 End Class

@@ -881,7 +881,7 @@ Public Class bReceiptPayment
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             mydata = Nothing
         End Try
@@ -895,7 +895,7 @@ Public Class bReceiptPayment
             mydata = New Solroza.Banking.CBS.CBSData.dReceiptPayment
             GetDetail = mydata.GetDetail(TrnDate, RefNo, Type, sQuery)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDetail", gModuleName)
+            Throw LANVOVEXError(ex, "GetDetail", gModuleName)
         Finally
             mydata = Nothing
         End Try
@@ -950,7 +950,7 @@ Public Class bReceiptPayment
             End If
             Return False
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             dtTemp = Nothing
             mydata = Nothing
@@ -1037,7 +1037,7 @@ Public Class bReceiptPayment
 
             dt = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -1106,7 +1106,7 @@ Public Class bReceiptPayment
             dr("OprRundate") = CDate(m_OprRunDate).AddHours(Date.Now.Hour).AddMinutes(Date.Now.Minute).AddSeconds(Date.Now.Second)
             dr("BeneficiaryCode") = IIf(m_BeneficiaryCode = 0, DBNull.Value, m_BeneficiaryCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -1124,7 +1124,7 @@ Public Class bReceiptPayment
 
             Return mydata.DeleteFunction(CurrencyDate, RefNo, Type)
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteFunction", gModuleName)
+            Throw LANVOVEXError(ex, "DeleteFunction", gModuleName)
         Finally
             mydata = Nothing
         End Try
@@ -1456,7 +1456,7 @@ Public Class bReceiptPayment
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "PassRejectRecord", gModuleName)
+            Throw LANVOVEXError(ex, "PassRejectRecord", gModuleName)
         Finally
             mydata = Nothing
             oDailyTrn = Nothing
@@ -1476,7 +1476,7 @@ Public Class bReceiptPayment
 
             Return mydata.GetAutoNo(TableName1, CurrencyDate, RefNo, Type)
         Catch ex As Exception
-            Throw VSTLError(ex, gVSTErrorPath, gModuleName)
+            Throw LANVOVEXError(ex, gVSTErrorPath, gModuleName)
         Finally
             mydata = Nothing
         End Try
@@ -1491,7 +1491,7 @@ Public Class bReceiptPayment
             mydata = New Solroza.Banking.CBS.CBSData.dReceiptPayment
             Return mydata.GetEmptyTable(TableName, query)
         Catch ex As Exception
-            Throw VSTLError(ex, gVSTErrorPath, gModuleName)
+            Throw LANVOVEXError(ex, gVSTErrorPath, gModuleName)
         Finally
             mydata = Nothing
         End Try
@@ -1505,7 +1505,7 @@ Public Class bReceiptPayment
 
             Return mydata.GetLastNo
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLastNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetLastNo", gModuleName)
         Finally
             mydata = Nothing
         End Try
@@ -1524,7 +1524,7 @@ Public Class bReceiptPayment
 
             Return mydata.GetLastNo1(RefNo, CurrencyDate, Type, TableName, UpdateMode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLastNo1", gModuleName)
+            Throw LANVOVEXError(ex, "GetLastNo1", gModuleName)
         Finally
             mydata = Nothing
         End Try
@@ -1541,7 +1541,7 @@ Public Class bReceiptPayment
 
             Return mydata.GetCashDetail(ReferenceNo, TransactionDate, Mode, pBranchCode, blank, pModuleId, pWithTransaction, pCurrencyCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCashDetail", gModuleName)
+            Throw LANVOVEXError(ex, "GetCashDetail", gModuleName)
         Finally
             mydata = Nothing
         End Try
@@ -1554,7 +1554,7 @@ Public Class bReceiptPayment
             mydata = New Solroza.Banking.CBS.CBSData.dReceiptPayment
             Return mydata.GetCash(Currencyode, UserId, BranchCode, blank)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCash", gModuleName)
+            Throw LANVOVEXError(ex, "GetCash", gModuleName)
         Finally
             mydata = Nothing
         End Try
@@ -1824,7 +1824,7 @@ Public Class bReceiptPayment
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertPaymentData", gModuleName)
+            Throw LANVOVEXError(ex, "InsertPaymentData", gModuleName)
         Finally
             ' dtMain is cleared on success as well, so GetRecord must run again before a
             ' modify or FillProperties.
@@ -1998,7 +1998,7 @@ Public Class bReceiptPayment
 
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertData", gModuleName)
+            Throw LANVOVEXError(ex, "InsertData", gModuleName)
         Finally
             dtMain = Nothing
         End Try
@@ -2013,7 +2013,7 @@ Public Class bReceiptPayment
                 Return Convert.ToDouble(s.ToString.Trim())
             End If
         Catch ex As Exception
-            basGen.VSTLError(ex, "DataCommon", "GetDoubleValue")
+            basGen.LANVOVEXError(ex, "DataCommon", "GetDoubleValue")
             Throw ex
         End Try
     End Function
@@ -2140,7 +2140,7 @@ Public Class bReceiptPayment
             Next
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertData", gModuleName)
+            Throw LANVOVEXError(ex, "InsertData", gModuleName)
         Finally
             ' This clears dtMain even though InsertUpdateRecord calls this method after its
             ' header save, so the object must be reloaded before the next modify.
@@ -2163,7 +2163,7 @@ Public Class bReceiptPayment
 
             Return mydata.GetPartyAddress(pAcNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPartyAddress", gModuleName)
+            Throw LANVOVEXError(ex, "GetPartyAddress", gModuleName)
         Finally
             mydata = Nothing
         End Try
@@ -2177,7 +2177,7 @@ Public Class bReceiptPayment
 
             Return mydata.GetCurrencyName(CurrencyCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCurrencyName", gModuleName)
+            Throw LANVOVEXError(ex, "GetCurrencyName", gModuleName)
         Finally
             mydata = Nothing
         End Try
@@ -2190,7 +2190,7 @@ Public Class bReceiptPayment
             mydata = New Solroza.Banking.CBS.CBSData.dReceiptPayment
             Return mydata.GetPartyDetails(pType, pValue)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPartyDetails", gModuleName)
+            Throw LANVOVEXError(ex, "GetPartyDetails", gModuleName)
         Finally
             mydata = Nothing
         End Try
@@ -2203,7 +2203,7 @@ Public Class bReceiptPayment
             mydata = New Solroza.Banking.CBS.CBSData.dReceiptPayment
             Return mydata.GetCrossRate(pBuyCurrency, pSellCurrency)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCurrencyName", gModuleName)
+            Throw LANVOVEXError(ex, "GetCurrencyName", gModuleName)
         Finally
             mydata = Nothing
         End Try
@@ -2217,7 +2217,7 @@ Public Class bReceiptPayment
             mydata = New Solroza.Banking.CBS.CBSData.dReceiptPayment
             Return mydata.GetCurrRate(pCurrency, pFieldName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCurrRate", gModuleName)
+            Throw LANVOVEXError(ex, "GetCurrRate", gModuleName)
         Finally
             mydata = Nothing
         End Try
@@ -2230,7 +2230,7 @@ Public Class bReceiptPayment
             mydata = New Solroza.Banking.CBS.CBSData.dReceiptPayment
             Return mydata.GetCBSCurrencyRate(pCurrencyCode, pCBSConnected, IsMoneyExchange, pFieldName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCBSCurrencyRate", gModuleName)
+            Throw LANVOVEXError(ex, "GetCBSCurrencyRate", gModuleName)
         Finally
             mydata = Nothing
         End Try
@@ -2322,7 +2322,7 @@ Public Class bReceiptPayment
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRateApprovalData", gModuleName)
+            Throw LANVOVEXError(ex, "GetRateApprovalData", gModuleName)
         Finally
             mydata = Nothing
 
@@ -2342,7 +2342,7 @@ Public Class bReceiptPayment
             Return mydata.GetMaxDenomination(pCurrencyCode)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCurrencyName", gModuleName)
+            Throw LANVOVEXError(ex, "GetCurrencyName", gModuleName)
         Finally
             mydata = Nothing
         End Try
@@ -2357,7 +2357,7 @@ Public Class bReceiptPayment
             Return mydata.CheckControl(pCurrencyCode)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCurrencyName", gModuleName)
+            Throw LANVOVEXError(ex, "GetCurrencyName", gModuleName)
         Finally
             mydata = Nothing
         End Try
@@ -2386,7 +2386,7 @@ Public Class bReceiptPayment
             ' that FillProperties stores for a missing date makes this line throw.
             GetREFNo = GetREFNo & "H" & Right(m_CurrencyDate.Year.ToString, 2) & m_CurrencyDate.DayOfYear.ToString.PadLeft(3, "0") & mydata.NextNumber(Enums.EnumClass.RunningNumbersEnum.MoneyExchangeNumber).ToString.PadLeft(6, "0")
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     Public Function GetListForAuthoirsation(ByVal pTrnDate As Date, ByVal pBranchCode As Int32, Optional ByVal pSpr As Int32 = 0) As DataTable
@@ -2394,7 +2394,7 @@ Public Class bReceiptPayment
         Try
             Return New Solroza.Banking.CBS.CBSData.dReceiptPayment().GetListForAuthoirsation(pTrnDate, pBranchCode, pSpr)
         Catch ex As Exception
-            Throw VSTLError(ex, cProcedureName, gModuleName)
+            Throw LANVOVEXError(ex, cProcedureName, gModuleName)
         End Try
     End Function
     Public Function GetListByChargeId(ByVal pChargeId As Int32, ByVal pBranchId As Int32, Optional ByVal pAcType As Int32 = 0, Optional ByVal pCurrencyCode As String = "", Optional ByVal pCheckBankPara As Boolean = True) As DataTable
@@ -2404,7 +2404,7 @@ Public Class bReceiptPayment
             mydata = New Solroza.Banking.CBS.CBSData.dReceiptPayment()
             Return mydata.GetListByChargeId(pChargeId, pBranchId, pAcType, pCurrencyCode, pCheckBankPara)
         Catch ex As Exception
-            Throw VSTLError(ex, cProcedureName, gModuleName)
+            Throw LANVOVEXError(ex, cProcedureName, gModuleName)
         Finally
             mydata = Nothing
         End Try
@@ -2415,7 +2415,7 @@ Public Class bReceiptPayment
         Try
             Return New Solroza.Banking.CBS.CBSData.dReceiptPayment().ValidateRatewithPattern(pAcNo, pCashierId, pBranchCode, pCurrency, pRate, pType, pCheckOnlyMinMaxRate)
         Catch ex As Exception
-            Throw VSTLError(ex, cProcedureName, gModuleName)
+            Throw LANVOVEXError(ex, cProcedureName, gModuleName)
         End Try
     End Function
     Public Function GetPatternWiseRate(ByVal pAcNo As Long, ByVal pCashierId As Int32, ByVal pBranchCode As Int32, ByVal pCurrency As String, ByVal pType As Double, ByRef pEnable As Boolean) As Double
@@ -2423,7 +2423,7 @@ Public Class bReceiptPayment
         Try
             Return New Solroza.Banking.CBS.CBSData.dReceiptPayment().GetPatternWiseRate(pAcNo, pCashierId, pBranchCode, pCurrency, pType, pEnable)
         Catch ex As Exception
-            Throw VSTLError(ex, cProcedureName, gModuleName)
+            Throw LANVOVEXError(ex, cProcedureName, gModuleName)
         End Try
     End Function
     Public Function GetRateChangeData(ByVal pCashierId As Int32) As DataTable
@@ -2431,7 +2431,7 @@ Public Class bReceiptPayment
         Try
             Return New Solroza.Banking.CBS.CBSData.dReceiptPayment().GetRateChangeData(pCashierId)
         Catch ex As Exception
-            Throw VSTLError(ex, cProcedureName, gModuleName)
+            Throw LANVOVEXError(ex, cProcedureName, gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -2442,7 +2442,7 @@ Public Class bReceiptPayment
         Try
             Return New Solroza.Banking.CBS.CBSData.dReceiptPayment().GetReceiptPringingData(pRefNo, pRefDate, pdt, pdtDetail)
         Catch ex As Exception
-            Throw VSTLError(ex, cProcedureName, gModuleName)
+            Throw LANVOVEXError(ex, cProcedureName, gModuleName)
         End Try
     End Function
 End Class

@@ -131,7 +131,7 @@ Public Class bRecoveryAllotment
                 Try
                     ' IIf evaluates both arguments and returns Object, and the assignment converts
                     ' that to the property type at run time. A column value out of range, such as
-                    ' 40000 for the Short RecMonth, throws here and is rethrown through VSTLError.
+                    ' 40000 for the Short RecMonth, throws here and is rethrown through LANVOVEXError.
                     Auto = IIf(IsDBNull(.Item("Auto")), 0, .Item("Auto"))
                     Branchcode = IIf(IsDBNull(.Item("Branchcode")), 0, .Item("Branchcode"))
                     EmpCode = IIf(IsDBNull(.Item("EmpCode")), 0, .Item("EmpCode"))
@@ -143,7 +143,7 @@ Public Class bRecoveryAllotment
                     Opr = IIf(IsDBNull(.Item("Opr")), 0, .Item("Opr"))
                     EntryNode = IIf(IsDBNull(.Item("EntryNode")), 0, .Item("EntryNode"))
                 Catch ex As Exception
-                    Throw VSTLError(ex, "FillProperties", gModuleName)
+                    Throw LANVOVEXError(ex, "FillProperties", gModuleName)
                 End Try
             End With
         End If
@@ -168,7 +168,7 @@ Public Class bRecoveryAllotment
                 .Item("EntryNode") = IIf(EntryNode = 0, DBNull.Value, EntryNode)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -186,7 +186,7 @@ Public Class bRecoveryAllotment
             FillProperties()
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -216,7 +216,7 @@ Public Class bRecoveryAllotment
                 FillProperties()
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
 
         Return blnFlag

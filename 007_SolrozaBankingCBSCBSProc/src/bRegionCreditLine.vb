@@ -166,7 +166,7 @@ Public Class bRegionCreditLine
             End With
         Catch exc As Exception
             lobjErr = exc
-            Throw VSTLError(lobjErr, "FillProperties", gModuleName)
+            Throw LANVOVEXError(lobjErr, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -193,7 +193,7 @@ Public Class bRegionCreditLine
             End With
         Catch exc As Exception
             lobjErr = exc
-            Throw VSTLError(lobjErr, "FillRs", gModuleName)
+            Throw LANVOVEXError(lobjErr, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -219,7 +219,7 @@ Public Class bRegionCreditLine
 
         Catch exc As Exception
             lobjErr = exc
-            Throw VSTLError(lobjErr, "GetRecord", gModuleName)
+            Throw LANVOVEXError(lobjErr, "GetRecord", gModuleName)
         Finally
             lobjBR = Nothing
         End Try
@@ -299,7 +299,7 @@ Public Class bRegionCreditLine
 
         Catch exc As Exception
             lobjErr = exc
-            Throw VSTLError(lobjErr, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(lobjErr, "InsertUpdateRecord", gModuleName)
         Finally
             rsMain = Nothing
             lobjBase = Nothing
@@ -332,7 +332,7 @@ Public Class bRegionCreditLine
 
         Catch exc As Exception
             lobjErr = exc
-            Throw VSTLError(lobjErr, "GetRecordForUpdate", gModuleName)
+            Throw LANVOVEXError(lobjErr, "GetRecordForUpdate", gModuleName)
         Finally
             lobjBR = Nothing
         End Try
@@ -342,7 +342,7 @@ Public Class bRegionCreditLine
         Try
             GetUnAuthorisedList = (New dRegionCreditLine).GetUnAuthorisedList(lngBranchId, pSpr)
         Catch exc As Exception
-            Throw VSTLError(exc, "GetUnAuthorisedList", gModuleName)
+            Throw LANVOVEXError(exc, "GetUnAuthorisedList", gModuleName)
         End Try
     End Function
 
@@ -372,7 +372,7 @@ Public Class bRegionCreditLine
             End If
 
         Catch exc As Exception
-            Throw VSTLError(exc, "IsValid", gModuleName)
+            Throw LANVOVEXError(exc, "IsValid", gModuleName)
         Finally
             lBankLimit = Nothing
         End Try
@@ -428,7 +428,7 @@ Public Class bRegionCreditLine
                 ErrorString = GetBusinessMessage(BusinessResource.CustomerResource, "CustMsg0087")
             End If
         Catch exc As Exception
-            Throw VSTLError(exc, "PassCrLine", gModuleName)
+            Throw LANVOVEXError(exc, "PassCrLine", gModuleName)
         Finally
             lrsTemp = Nothing
             rsMain = Nothing
@@ -475,7 +475,7 @@ Public Class bRegionCreditLine
                 Exit Function
             End If
         Catch exc As Exception
-            Throw VSTLError(exc, "RejectCrLine", gModuleName)
+            Throw LANVOVEXError(exc, "RejectCrLine", gModuleName)
         Finally
 
             lobjCustomer = Nothing
@@ -507,7 +507,7 @@ Public Class bRegionCreditLine
                 Return True
             End If
         Catch exc As Exception
-            Throw VSTLError(exc, "UpdateBankCrLineForAutho", gModuleName)
+            Throw LANVOVEXError(exc, "UpdateBankCrLineForAutho", gModuleName)
         Finally
 
             lBankLine = Nothing
@@ -517,7 +517,7 @@ Public Class bRegionCreditLine
         Try
             GetCountryCode = (New dRegionCreditLine).GetCountryCode(pRegionCode)
         Catch exc As Exception
-            Throw VSTLError(exc, "GetCountryCode", gModuleName)
+            Throw LANVOVEXError(exc, "GetCountryCode", gModuleName)
         End Try
     End Function
 
@@ -538,7 +538,7 @@ Public Class bRegionCreditLine
                 ErrorString = GetBusinessMessage(BusinessResource.CustomerResource, "CustMsg0091")
             End If
         Catch exc As Exception
-            Throw VSTLError(exc, "UpdateBankCreditLine", gModuleName)
+            Throw LANVOVEXError(exc, "UpdateBankCreditLine", gModuleName)
         Finally
             lobjBankCreditLine = Nothing
         End Try

@@ -82,7 +82,7 @@ Public Class bRegions
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -110,7 +110,7 @@ Public Class bRegions
 
             InsertUpdateRecord = RetVal
         Catch Ex As Exception
-            Throw VSTLError(Ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(Ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     Private Sub RecordChanges()
@@ -144,7 +144,7 @@ Public Class bRegions
                 NodeId, System.DBNull.Value, mvarCode, 0, 0, Nothing)
             End If
         Catch Ex As Exception
-            Throw VSTLError(Ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(Ex, "RecordChanges", gModuleName)
         End Try
     End Sub
 
@@ -163,7 +163,7 @@ Public Class bRegions
             End If
             GetList = rsMain
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetList", gModuleName)
+            Throw LANVOVEXError(Ex, "GetList", gModuleName)
         End Try
     End Function
 

@@ -2,7 +2,7 @@ Imports Solroza.Banking.CBS.CBSData
 Imports Solroza.Banking.CBS.Enums.EnumClass
 ''' <summary>
 ''' Holds one rejection record for a transaction and saves it through dRejectReasonTrn. Errors from
-''' any step are rethrown via VSTLError, so callers get exceptions rather than a False result.
+''' any step are rethrown via LANVOVEXError, so callers get exceptions rather than a False result.
 ''' </summary>
 Public Class bRejectReasonTrn
     Inherits BusinessCommon
@@ -243,7 +243,7 @@ Public Class bRejectReasonTrn
                 Status = IIf(IsDBNull(.Item("Status")), 0, .Item("Status"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     '--------------------------------------------------
@@ -285,7 +285,7 @@ Public Class bRejectReasonTrn
                 .Item("Status") = IIf(Status = 0, System.DBNull.Value, Status)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -306,7 +306,7 @@ Public Class bRejectReasonTrn
                 GetRecord = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -337,7 +337,7 @@ Public Class bRejectReasonTrn
             Call FillProperties()
             odbRejectReasonTrn = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
         ' False only when the data layer reports it; failures arrive as exceptions instead.
         Return RetVal

@@ -97,7 +97,7 @@ Public Class bRemarks
             ' Short range throws and is wrapped as a FillProperties error.
             Status = Val(dr("Status") & "")
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -115,7 +115,7 @@ Public Class bRemarks
                 .Rows(0).Item("Status") = Status
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -129,7 +129,7 @@ Public Class bRemarks
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -167,7 +167,7 @@ Public Class bRemarks
                 Return blnReturnValue
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     Public Function GetList(ByVal pAcNo As Double, Optional ByVal SerialNumber As Int16 = 0) As DataTable
@@ -176,7 +176,7 @@ Public Class bRemarks
             objRemarks = New dRemarks()
             Return objRemarks.GetList(pAcNo, SerialNumber)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             objRemarks = Nothing
         End Try
@@ -187,7 +187,7 @@ Public Class bRemarks
             objRemarks = New dRemarks()
             Return objRemarks.GetListDisplay(pAcNo, SerialNumber)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             objRemarks = Nothing
         End Try
@@ -206,14 +206,14 @@ Public Class bRemarks
             Dim objRemarks As New dRemarks()
             Return objRemarks.RemoveContents(AcnoID, CShort(SerialNumber))
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveContents", gModuleName)
+            Throw LANVOVEXError(ex, "RemoveContents", gModuleName)
         End Try
     End Function
     Public Function DeleteRecord(ByVal pBranchCode As Int32, ByVal lgAuto As Int32) As Boolean
         Try
             Return New dRemarks().DeleteRecord(pBranchCode, lgAuto)
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteRecord", gModuleName)
+            Throw LANVOVEXError(ex, "DeleteRecord", gModuleName)
         End Try
     End Function
 
@@ -254,7 +254,7 @@ Public Class bRemarks
                 End If
             Next
         Catch ex As Exception
-            Throw VSTLError(ex, "ReverseRemarksDetails", gModuleName)
+            Throw LANVOVEXError(ex, "ReverseRemarksDetails", gModuleName)
         Finally
             clsRemarks = Nothing
         End Try

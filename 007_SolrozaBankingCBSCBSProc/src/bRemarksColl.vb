@@ -40,7 +40,7 @@ Public Class bRemarksColl
             Dim tblRemarksList As String = GetStrings(New bRemarks().GetList(pAcNo, SerialNumber), "^", "|")
             FillCollection(tblRemarksList)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecords", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecords", gModuleName)
         End Try
     End Sub
 
@@ -66,7 +66,7 @@ Public Class bRemarksColl
                 blnAdded = Add(strFields(0), Val(strFields(1)), Val(strFields(2)), strFields(3), strFields(4), Val(strFields(5)), strFields(6))
             Next
         Catch ex As Exception
-            Throw VSTLError(ex, "FillCollection", gModuleName)
+            Throw LANVOVEXError(ex, "FillCollection", gModuleName)
         End Try
     End Sub
 
@@ -80,7 +80,7 @@ Public Class bRemarksColl
                 Next
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveContents", gModuleName)
+            Throw LANVOVEXError(ex, "RemoveContents", gModuleName)
         End Try
     End Sub
 
@@ -94,7 +94,7 @@ Public Class bRemarksColl
                 Item = CType(mcolRemarks.Item(Index), bRemarks)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "Item", gModuleName)
+            Throw LANVOVEXError(ex, "Item", gModuleName)
         End Try
     End Function
 
@@ -103,7 +103,7 @@ Public Class bRemarksColl
             mcolRemarks.Remove(Index)
             Delete = True
         Catch ex As Exception
-            Throw VSTLError(ex, "Delete", gModuleName)
+            Throw LANVOVEXError(ex, "Delete", gModuleName)
         End Try
     End Function
 
@@ -138,7 +138,7 @@ Public Class bRemarksColl
 
             Add = True
         Catch ex As Exception
-            Throw VSTLError(ex, "Add", gModuleName)
+            Throw LANVOVEXError(ex, "Add", gModuleName)
         End Try
     End Function
 

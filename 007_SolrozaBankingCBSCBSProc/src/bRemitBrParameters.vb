@@ -8,7 +8,7 @@ Partial Public Class bRemitBrParameters
     ''' <summary>
     ''' bRemitBrParameters holds one RemitBrParameters row, keyed by branch, remittance type and
     ''' account. It loads the row, writes it back, and logs every field changed on edit to the
-    ''' change history. Every method rethrows through VSTLError with its own name and this module
+    ''' change history. Every method rethrows through LANVOVEXError with its own name and this module
     ''' name.
     ''' </summary>
     Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bRemitBrParameters"
@@ -480,7 +480,7 @@ Partial Public Class bRemitBrParameters
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -531,7 +531,7 @@ Partial Public Class bRemitBrParameters
             dr.Item("AllowFewDetails") = mvarAllowFewDetails
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -549,7 +549,7 @@ Partial Public Class bRemitBrParameters
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -599,7 +599,7 @@ Partial Public Class bRemitBrParameters
 
             InsertUpdateRecord = Ret
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -608,7 +608,7 @@ Partial Public Class bRemitBrParameters
         Try
 
         Catch ex As Exception
-            Throw VSTLError(ex, "SaveAll", gModuleName)
+            Throw LANVOVEXError(ex, "SaveAll", gModuleName)
         End Try
     End Function
 
@@ -621,7 +621,7 @@ Partial Public Class bRemitBrParameters
         Try
             Return New CBSData.dRemitBrParameters().GetNextInstrumentNo(pBranchCode, pAcNo, pRmType)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextInstrumentNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetNextInstrumentNo", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -634,7 +634,7 @@ Partial Public Class bRemitBrParameters
         Try
             Return New CBSData.dRemitBrParameters().CheckInstrumentNumberDuplicate(pInstrNo, pBranchCode, SubTrCode, pAcno, "")
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextInstrumentNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetNextInstrumentNo", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -902,20 +902,20 @@ Partial Public Class bRemitBrParameters
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
     End Sub
     ''' <summary>
     ''' Returns the next running number from the BatchIDs sequence. Each call consumes one number.
     ''' CInt throws OverflowException if the number exceeds the Integer range, and that error
-    ''' surfaces wrapped by VSTLError.
+    ''' surfaces wrapped by LANVOVEXError.
     ''' </summary>
     Private Function GetCorrectionBatchID() As Integer
         Dim objrs As New bRunningNumbers()
         Try
             GetCorrectionBatchID = CInt(objrs.NextNumber(Enums.EnumClass.RunningNumbersEnum.BatchIDs))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCorrectionBatchId", gModuleName)
+            Throw LANVOVEXError(ex, "GetCorrectionBatchId", gModuleName)
         End Try
 
     End Function

@@ -6,7 +6,7 @@ Partial Public Class bRemitParameters : Inherits BusinessCommon
     ''' <summary>
     ''' Keeps the settings of one remittance type and ledger account. The head-office row sits in
     ''' rsMain, and the branch-level settings sit in RemitBrParam. gModuleName is passed to
-    ''' VSTLError so that rethrown errors name this class.
+    ''' LANVOVEXError so that rethrown errors name this class.
     ''' </summary>
     Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bRemitParameters"
     ''' <summary>
@@ -321,7 +321,7 @@ Partial Public Class bRemitParameters : Inherits BusinessCommon
             ProtectionNoAtPrint = IIf(IsDBNull(dr.Item("ProtectionNoAtPrint")), 0, dr.Item("ProtectionNoAtPrint"))
             CheckTrndateForPay = IIf(IsDBNull(dr.Item("CheckTrndateForPay")), 0, dr.Item("CheckTrndateForPay"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -359,7 +359,7 @@ Partial Public Class bRemitParameters : Inherits BusinessCommon
                 .Rows(0)("CheckTrndateForPay") = CheckTrndateForPay
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -397,7 +397,7 @@ Partial Public Class bRemitParameters : Inherits BusinessCommon
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -407,7 +407,7 @@ Partial Public Class bRemitParameters : Inherits BusinessCommon
         Try
             Return New dRemitParameters().GetList(RemitType)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 
@@ -426,7 +426,7 @@ Partial Public Class bRemitParameters : Inherits BusinessCommon
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 
@@ -482,7 +482,7 @@ Partial Public Class bRemitParameters : Inherits BusinessCommon
             If blnOK Then InsertUpdateRecord = True Else InsertUpdateRecord = False
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, CStr(InsertUpdateRecord), gModuleName)
+            Throw LANVOVEXError(ex, CStr(InsertUpdateRecord), gModuleName)
         End Try
     End Function
 
@@ -574,7 +574,7 @@ Partial Public Class bRemitParameters : Inherits BusinessCommon
                     End If
             End Select
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         End Try
     End Function
 
@@ -599,7 +599,7 @@ Partial Public Class bRemitParameters : Inherits BusinessCommon
             IsValidAccountStatus = blnOK
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, CStr(IsValidAccountStatus), gModuleName)
+            Throw LANVOVEXError(ex, CStr(IsValidAccountStatus), gModuleName)
         End Try
     End Function
 
@@ -607,7 +607,7 @@ Partial Public Class bRemitParameters : Inherits BusinessCommon
         Try
             Return New dRemitParameters().CheckDuplicateRmParam(RemitType, Acno, lgBranchId)
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckDuplicateRmParam", gModuleName)
+            Throw LANVOVEXError(ex, "CheckDuplicateRmParam", gModuleName)
         End Try
     End Function
 
@@ -659,7 +659,7 @@ Partial Public Class bRemitParameters : Inherits BusinessCommon
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidAccount", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidAccount", gModuleName)
         End Try
     End Function
     Public Function SaveAll()
@@ -738,7 +738,7 @@ Partial Public Class bRemitParameters : Inherits BusinessCommon
                 End Select
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidFinal", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidFinal", gModuleName)
         End Try
     End Function
 
@@ -776,7 +776,7 @@ Partial Public Class bRemitParameters : Inherits BusinessCommon
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidInstrAlpha_No", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidInstrAlpha_No", gModuleName)
         End Try
     End Function
 
@@ -789,7 +789,7 @@ Partial Public Class bRemitParameters : Inherits BusinessCommon
         Try
             Return New dDDPOBranchStock().stockExists(RemitBrParam.BranchCode, IIf(RemitBrParam.RemitType = RemittanceParam.DD, 1, 2), RemitBrParam.InstrumentAlpha, RemitBrParam.InstrumentNumber)
         Catch ex As Exception
-            Throw VSTLError(ex, CStr(isStockAvailable), gModuleName)
+            Throw LANVOVEXError(ex, CStr(isStockAvailable), gModuleName)
         End Try
     End Function
 
@@ -806,7 +806,7 @@ Partial Public Class bRemitParameters : Inherits BusinessCommon
                 Return Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcListForTransaction", gModuleName)
+            Throw LANVOVEXError(ex, "GetAcListForTransaction", gModuleName)
         End Try
     End Function
 
@@ -817,7 +817,7 @@ Partial Public Class bRemitParameters : Inherits BusinessCommon
         Try
             Return New dRemitParameters().DeleteRemitParameters(RemitType, AcNo)
         Catch ex As Exception
-            Throw VSTLError(ex, CStr(isStockAvailable()), gModuleName)
+            Throw LANVOVEXError(ex, CStr(isStockAvailable()), gModuleName)
         End Try
     End Function
 
@@ -998,7 +998,7 @@ Partial Public Class bRemitParameters : Inherits BusinessCommon
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
     End Sub
 
@@ -1011,7 +1011,7 @@ Partial Public Class bRemitParameters : Inherits BusinessCommon
         Try
             Return CorrectionNumber.NextNumber(RunningNumbersEnum.CorrectionNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCorrectionBatchId", gModuleName)
+            Throw LANVOVEXError(ex, "GetCorrectionBatchId", gModuleName)
         End Try
     End Function
 

@@ -28,7 +28,7 @@ Partial Public Class bRemitTransaction
                 GetRecordOnBatch = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordOnBatch", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordOnBatch", gModuleName)
         End Try
     End Function
 
@@ -221,7 +221,7 @@ Partial Public Class bRemitTransaction
                 objData = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -283,7 +283,7 @@ Partial Public Class bRemitTransaction
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -319,7 +319,7 @@ Partial Public Class bRemitTransaction
             blnResult = fMarkDDLost(False)
             LostInsUpdRec = blnResult
         Catch ex As Exception
-            Throw VSTLError(ex, "LostInsUpdRec", gModuleName)
+            Throw LANVOVEXError(ex, "LostInsUpdRec", gModuleName)
         End Try
     End Function
 
@@ -415,7 +415,7 @@ Partial Public Class bRemitTransaction
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "fMarkDDLost(", gModuleName)
+            Throw LANVOVEXError(ex, "fMarkDDLost(", gModuleName)
         End Try
     End Function
 
@@ -475,7 +475,7 @@ Partial Public Class bRemitTransaction
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "fMarkPOCancelRevalAutho", gModuleName)
+            Throw LANVOVEXError(ex, "fMarkPOCancelRevalAutho", gModuleName)
         End Try
     End Function
 

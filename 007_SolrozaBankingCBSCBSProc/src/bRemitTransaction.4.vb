@@ -150,7 +150,7 @@ Optional ByVal pTrnDate As Object = Nothing) As Boolean
         End With
 
         ' CInt requires a numeric instrument number; a non-numeric one raises an error, which
-        ' is rethrown through VSTLError.
+        ' is rethrown through LANVOVEXError.
         If objDDPaid.GetRecordForDDNo(Me.BranchCode, pAlphaNo, CInt(pInstNo), Nothing) = True Then
             flg = False
             ErrorStr &= GetBusinessMessage(BusinessResource.CommonResource, "Msg0611") & vbCrLf
@@ -185,7 +185,7 @@ Optional ByVal pTrnDate As Object = Nothing) As Boolean
         Return flg
 
     Catch ex As Exception
-        Throw VSTLError(ex, "fIsDDCancalable", gModuleName)
+        Throw LANVOVEXError(ex, "fIsDDCancalable", gModuleName)
     End Try
 End Function
 ''' <summary>
@@ -313,7 +313,7 @@ Public Function fIsBCPOCancalable(Optional ByVal pBranchId As Integer = 0, _
             End If
         End With
     Catch ex As Exception
-        Throw VSTLError(ex, "fIsBCPOCancalable", gModuleName)
+        Throw LANVOVEXError(ex, "fIsBCPOCancalable", gModuleName)
     End Try
     ' This is reached only when no error was thrown, since errors are rethrown from the Catch.
     Return flg
@@ -382,7 +382,7 @@ End Function
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         End Try
     End Function
 
@@ -425,7 +425,7 @@ Optional ByVal pTrnDate As Object = Nothing) As Boolean
 
 
     Catch ex As Exception
-        Throw VSTLError(ex, "IsValidDDLostReversal", gModuleName)
+        Throw LANVOVEXError(ex, "IsValidDDLostReversal", gModuleName)
     End Try
 End Function
 Private Function IsValidDDLost() As Boolean
@@ -450,7 +450,7 @@ Private Function IsValidDDLost() As Boolean
             IsValidDDLost = False
         End If
     Catch ex As Exception
-        Throw VSTLError(ex, "IsValidDDLost", gModuleName)
+        Throw LANVOVEXError(ex, "IsValidDDLost", gModuleName)
     End Try
 End Function
 Private Function IsValidBCPOLost() As Boolean
@@ -472,7 +472,7 @@ Private Function IsValidBCPOLost() As Boolean
         End If
 
     Catch ex As Exception
-        Throw VSTLError(ex, "GetRecord", gModuleName)
+        Throw LANVOVEXError(ex, "GetRecord", gModuleName)
     End Try
 End Function
 #End Region

@@ -55,7 +55,7 @@ Partial Public Class bRemitTransaction
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidDupDD", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidDupDD", gModuleName)
         End Try
     End Function
 
@@ -71,7 +71,7 @@ Partial Public Class bRemitTransaction
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidDupBCPO", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidDupBCPO", gModuleName)
         End Try
     End Function
 
@@ -218,7 +218,7 @@ Partial Public Class bRemitTransaction
             CalcServiceTaxCommInfo = AcNature
             CalcServiceTaxVchInfo = Field
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -242,7 +242,7 @@ Partial Public Class bRemitTransaction
             'Pickup Charges For Bank Nature & not Based  on No. of Cheques
             CalculateCommission_Exchange = mChgCalc.GetRunTimeChgForPatternSubPattern(pAcNo, pChargesType, pPatNo, pSubPatNo, mAcNo, pAmt, pAmt, pBranchId, False, False, pDefChg_CommAmt, pOutServiceTax, pOutServiceTaxInfo, pOutServiceTaxVouchInfo)
         Catch ex As Exception
-            Throw VSTLError(ex, "CalculateCommission_Exchange", gModuleName)
+            Throw LANVOVEXError(ex, "CalculateCommission_Exchange", gModuleName)
         Finally
             mChgCalc = Nothing
         End Try
@@ -295,7 +295,7 @@ Partial Public Class bRemitTransaction
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "fChkTrsfCancelIsSame", gModuleName)
+            Throw LANVOVEXError(ex, "fChkTrsfCancelIsSame", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -362,7 +362,7 @@ Partial Public Class bRemitTransaction
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidBCPO", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidBCPO", gModuleName)
         End Try
     End Function
 
@@ -532,7 +532,7 @@ Partial Public Class bRemitTransaction
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "fPostAcEntriesForCancel", gModuleName)
+            Throw LANVOVEXError(ex, "fPostAcEntriesForCancel", gModuleName)
         End Try
     End Function
 
@@ -567,7 +567,7 @@ Partial Public Class bRemitTransaction
             mDTrnREmit = Nothing
             mTrnRemitDetails = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "fDiscardOrgEntry", gModuleName)
+            Throw LANVOVEXError(ex, "fDiscardOrgEntry", gModuleName)
         End Try
     End Function
 End Class

@@ -156,7 +156,7 @@ Partial Public Class bRemitTransaction
             lTrnDaily = Nothing
 
         Catch Ex As Exception
-            Throw VSTLError(Ex, "fPostAcEntriesForRevalidate", gModuleName)
+            Throw LANVOVEXError(Ex, "fPostAcEntriesForRevalidate", gModuleName)
         End Try
 
     End Function
@@ -389,7 +389,7 @@ Partial Public Class bRemitTransaction
             Next
 
         Catch Ex As Exception
-            Throw VSTLError(Ex, "fPostAcEntriesForDupIssue", gModuleName)
+            Throw LANVOVEXError(Ex, "fPostAcEntriesForDupIssue", gModuleName)
         End Try
 
     End Function
@@ -447,7 +447,7 @@ Partial Public Class bRemitTransaction
             UpdatePayOrderOnDuplicate = False
 
         Catch Ex As Exception
-            Throw VSTLError(Ex, "UpdatePayOrderOnDuplicate", gModuleName)
+            Throw LANVOVEXError(Ex, "UpdatePayOrderOnDuplicate", gModuleName)
         End Try
 
     End Function
@@ -499,7 +499,7 @@ Partial Public Class bRemitTransaction
             End With
 
         Catch Ex As Exception
-            Throw VSTLError(Ex, "fGetLastRemitTransNo", gModuleName)
+            Throw LANVOVEXError(Ex, "fGetLastRemitTransNo", gModuleName)
 
         Finally
             'Releasing The Resources
@@ -563,7 +563,7 @@ Partial Public Class bRemitTransaction
             lobjTrnRemitDetails = Nothing
 
         Catch Ex As Exception
-            Throw VSTLError(Ex, "FetchDdDetails", gModuleName)
+            Throw LANVOVEXError(Ex, "FetchDdDetails", gModuleName)
         End Try
     End Function
 
@@ -582,7 +582,7 @@ Partial Public Class bRemitTransaction
             Favouring = mTrnDailyMtlyTrans.PayOrderDetails.Favouring
 
         Catch Ex As Exception
-            Throw VSTLError(Ex, "FetchBCDetails", gModuleName)
+            Throw LANVOVEXError(Ex, "FetchBCDetails", gModuleName)
         End Try
     End Function
 
@@ -596,7 +596,7 @@ Partial Public Class bRemitTransaction
             Return lResult
 
         Catch Ex As Exception
-            Throw VSTLError(Ex, "ImportDDFileOfConstBk", gModuleName)
+            Throw LANVOVEXError(Ex, "ImportDDFileOfConstBk", gModuleName)
 
         End Try
 
@@ -608,7 +608,7 @@ Partial Public Class bRemitTransaction
         Try
 
         Catch Ex As Exception
-            Throw VSTLError(Ex, "AddDuplicateDD", gModuleName)
+            Throw LANVOVEXError(Ex, "AddDuplicateDD", gModuleName)
         End Try
 
     End Function
@@ -650,7 +650,7 @@ Partial Public Class bRemitTransaction
 
             Return lSystemCharges
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetSysCalcCharges", gModuleName)
+            Throw LANVOVEXError(Ex, "GetSysCalcCharges", gModuleName)
         End Try
     End Function
 

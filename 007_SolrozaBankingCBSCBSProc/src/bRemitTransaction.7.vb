@@ -155,7 +155,7 @@ Partial Public Class bRemitTransaction : Inherits BusinessCommon
                 End With
             End If
         Catch exp As Exception
-            Throw VSTLError(exp, "PostAcEntryForChg", gModuleName)
+            Throw LANVOVEXError(exp, "PostAcEntryForChg", gModuleName)
         End Try
     End Function 'OLD NAME: PostAcEntryForChg
 
@@ -182,7 +182,7 @@ Partial Public Class bRemitTransaction : Inherits BusinessCommon
             End If
 
         Catch exp As Exception
-            Throw VSTLError(exp, "getChargesDesc", gModuleName)
+            Throw LANVOVEXError(exp, "getChargesDesc", gModuleName)
         End Try
     End Function 'OLD NAME: getChargesDesc
 
@@ -207,7 +207,7 @@ Partial Public Class bRemitTransaction : Inherits BusinessCommon
                 GetLatestRecordByInstAlphaNum = True
             End If
         Catch exp As Exception
-            Throw VSTLError(exp, "GetLatestRecordByInstAlphaNum", gModuleName)
+            Throw LANVOVEXError(exp, "GetLatestRecordByInstAlphaNum", gModuleName)
         End Try
     End Function 'OLD NAME: GetLatestRecordByInstAlphaNum
 
@@ -229,7 +229,7 @@ Partial Public Class bRemitTransaction : Inherits BusinessCommon
             For i = 0 To UBound(arrCalcServTaxBreakup) - 1
                 ' Each record needs six "^" fields in the order ChargesType, PatternNo, TaxCode,
                 ' Charges, LedgerCode, PLAcNo. Fewer fields raise an index error, which is
-                ' rethrown through VSTLError. Val turns non-numeric text into 0.
+                ' rethrown through LANVOVEXError. Val turns non-numeric text into 0.
                 arrSTaxVchInfo = Split(arrCalcServTaxBreakup(i), "^")
                 ' One log object is reused for every record, and each field is reassigned on every
                 ' pass.
@@ -257,7 +257,7 @@ Partial Public Class bRemitTransaction : Inherits BusinessCommon
             robjServTaxApplyLogData = Nothing
             objServTaxApplyLog = Nothing
         Catch exp As Exception
-            Throw VSTLError(exp, "ApplyServiceTaxLog", gModuleName)
+            Throw LANVOVEXError(exp, "ApplyServiceTaxLog", gModuleName)
         End Try
     End Function 'OLD NAME: ApplyServiceTaxLog
 
@@ -428,7 +428,7 @@ Partial Public Class bRemitTransaction : Inherits BusinessCommon
 
             Call sSaveDailyTrn(mAgstDailyTrans)
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateRemitPaybleReversVoucher", "BRemitTransactions")
+            Throw LANVOVEXError(ex, "GenerateRemitPaybleReversVoucher", "BRemitTransactions")
         Finally
             RBrParam = Nothing
             mAgstDailyTrans = Nothing
@@ -470,7 +470,7 @@ Partial Public Class bRemitTransaction : Inherits BusinessCommon
             End With
 
         Catch exp As Exception
-            Throw VSTLError(exp, "sSaveDailyTrn", "")
+            Throw LANVOVEXError(exp, "sSaveDailyTrn", "")
         Finally
             ' objDailyTrans is ByVal, so this clears only the local reference. The caller's object
             ' stays usable for its next leg.

@@ -545,7 +545,7 @@ Partial Public Class bRemitTransaction
             mvarCurrencyAmount = IIf(IsDBNull(dr("CurrencyAmount")) = True, 0, dr("CurrencyAmount"))
             mvarCashierAuto = IIf(IsDBNull(dr("CashierAuto")) = True, 0, dr("CashierAuto"))
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
 
 

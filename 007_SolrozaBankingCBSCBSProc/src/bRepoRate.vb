@@ -232,7 +232,7 @@ Public Class bRepoRate : Inherits BusinessCommon
                Authorised = IIf(IsDBNull(rsMain.Rows(0)("Authorised")), 0, rsMain.Rows(0)("Authorised"))
                marginRate = IIf(IsDBNull(rsMain.Rows(0)("marginRate")), 0, rsMain.Rows(0)("marginRate"))
            Catch excep As Exception
-               Throw VSTLError(excep, "FillProperties", g_modName)
+               Throw LANVOVEXError(excep, "FillProperties", g_modName)
            End Try
        End Sub
        ''' <summary>
@@ -264,7 +264,7 @@ Public Class bRepoRate : Inherits BusinessCommon
                    dr("marginRate") = marginRate
                End With
            Catch excep As Exception
-               Throw VSTLError(excep, "FillRs", g_modName)
+               Throw LANVOVEXError(excep, "FillRs", g_modName)
            End Try
        End Sub
 	
@@ -283,7 +283,7 @@ Public Class bRepoRate : Inherits BusinessCommon
 				Exit Function
 			End If
 		Catch excep As Exception
-			Throw VSTLError(excep, "GetRecord", g_modName)
+			Throw LANVOVEXError(excep, "GetRecord", g_modName)
 		Finally
 			objdRepo = Nothing
 		End Try
@@ -337,7 +337,7 @@ Public Class bRepoRate : Inherits BusinessCommon
                    ADDChangeHistory(CorrectedBranchCode, "RepoRate", "PLRNo", PLRNo, "New PLRNo " & PLRNo, PLRNo, 0, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, PLRNo, 0, StartingDate, Nothing, 0)
                End If
            Catch excep As Exception
-               Throw VSTLError(excep, "InsertUpdateRecord", g_modName)
+               Throw LANVOVEXError(excep, "InsertUpdateRecord", g_modName)
            Finally
                objdRepo = Nothing
            End Try
@@ -384,7 +384,7 @@ Public Class bRepoRate : Inherits BusinessCommon
 				End If
 			End If
 		Catch excep As Exception
-			Throw VSTLError(excep, "UpdateRateChange ", g_modName)
+			Throw LANVOVEXError(excep, "UpdateRateChange ", g_modName)
 		Finally
 			objdRepo = Nothing
 		End Try
@@ -405,7 +405,7 @@ Public Class bRepoRate : Inherits BusinessCommon
 				Exit Function
 			End If
 		Catch excep As Exception
-			Throw VSTLError(excep, "GetRecordForRateChange", g_modName)
+			Throw LANVOVEXError(excep, "GetRecordForRateChange", g_modName)
 		Finally
 			objdRepo = Nothing
 		End Try
@@ -420,7 +420,7 @@ Public Class bRepoRate : Inherits BusinessCommon
 			mobjDB = objdRepo.GetList
 			GetList = mobjDB
 		Catch excep As Exception
-			Throw VSTLError(excep, "GetList", g_modName)
+			Throw LANVOVEXError(excep, "GetList", g_modName)
 		Finally
 			objdRepo = Nothing
 			mobjDB = Nothing
@@ -436,7 +436,7 @@ Public Class bRepoRate : Inherits BusinessCommon
 			mobjDB = objdRepo.GetListForEdit
 			GetListForEdit = mobjDB
 		Catch excep As Exception
-			Throw VSTLError(excep, "GetList", g_modName)
+			Throw LANVOVEXError(excep, "GetList", g_modName)
 		Finally
 			objdRepo = Nothing
 			mobjDB = Nothing
@@ -450,7 +450,7 @@ Public Class bRepoRate : Inherits BusinessCommon
 			objdRepo = New dREPORate
 			GetListForAuthorisation = objdRepo.GetListForAuthorisation(pBranchCode, pSpr)
 		Catch excep As Exception
-			Throw VSTLError(excep, "GetListForAuthorisation", g_modName)
+			Throw LANVOVEXError(excep, "GetListForAuthorisation", g_modName)
 		Finally
 			objdRepo = Nothing
 		End Try
@@ -501,7 +501,7 @@ Public Class bRepoRate : Inherits BusinessCommon
 				UpdateChangeHistory(9999, "RepoRate", intPlrNo, iSpr, IIf(blnPass, 1, 0), AuthoNode, intPlrNo, Nothing, vStartDate)
 			End If
 		Catch excep As Exception
-			Throw VSTLError(excep, "PassReject", g_modName)
+			Throw LANVOVEXError(excep, "PassReject", g_modName)
 		End Try
 	End Function
 	
@@ -511,7 +511,7 @@ Public Class bRepoRate : Inherits BusinessCommon
 			objdRepo = New dREPORate
 			GetCurrentValidPLRList = objdRepo.GetCurrentValidPLRList(vrWorkingDate)
 		Catch excep As Exception
-			Throw VSTLError(excep, "GetCurrentValidPLRList", g_modName)
+			Throw LANVOVEXError(excep, "GetCurrentValidPLRList", g_modName)
 		Finally
 			objdRepo = Nothing
 		End Try
@@ -519,7 +519,7 @@ Public Class bRepoRate : Inherits BusinessCommon
 	
 	''' <summary>
 	''' CShort throws for text that is not a whole number within Short range, and the error is
-	''' rethrown through VSTLError. Returns "" when no table or no row comes back.
+	''' rethrown through LANVOVEXError. Returns "" when no table or no row comes back.
 	''' </summary>
 	Public Function GetDescForPatternNo(ByVal pPatternId As String) As String
 		Dim objdRepo As dREPORate
@@ -535,7 +535,7 @@ Public Class bRepoRate : Inherits BusinessCommon
 				Exit Function
 			End If
 		Catch excep As Exception
-			Throw VSTLError(excep, "GetDescForPatternNo", g_modName)
+			Throw LANVOVEXError(excep, "GetDescForPatternNo", g_modName)
 		Finally
 			objdRepo = Nothing
 			rsTemp = Nothing
@@ -553,7 +553,7 @@ Public Class bRepoRate : Inherits BusinessCommon
 			rsMain = objdRepo.GetAllRecordForPatternNo(intPatternCd, Nothing)
 			GetAllRecordForPatternNo = rsMain
 		Catch excep As Exception
-			Throw VSTLError(excep, "GetAllRecordForPatternNo", g_modName)
+			Throw LANVOVEXError(excep, "GetAllRecordForPatternNo", g_modName)
 		Finally
 			objdRepo = Nothing
 		End Try
@@ -565,7 +565,7 @@ Public Class bRepoRate : Inherits BusinessCommon
            Try
                CheckDuplicatePattern = objdRepo.CheckDuplicatePattern(PLRNo)
            Catch excep As Exception
-               Throw VSTLError(excep, "CheckDuplicate", g_modName)
+               Throw LANVOVEXError(excep, "CheckDuplicate", g_modName)
            Finally
                objdRepo = Nothing
            End Try
@@ -581,7 +581,7 @@ Public Class bRepoRate : Inherits BusinessCommon
            Try
                DeleteRecord = objData.DeleteRecord(intPlrNo, sDate, status)
            Catch excep As Exception
-               Throw VSTLError(excep, "CheckDuplicate", g_modName)
+               Throw LANVOVEXError(excep, "CheckDuplicate", g_modName)
            Finally
                objData = Nothing
            End Try
@@ -768,7 +768,7 @@ Public Class bRepoRate : Inherits BusinessCommon
                    End If
                End With
            Catch excep As Exception
-               Throw VSTLError(excep, "RecordChanges", g_modName)
+               Throw LANVOVEXError(excep, "RecordChanges", g_modName)
            Finally
                objHist = Nothing
                objRunNumbers = Nothing

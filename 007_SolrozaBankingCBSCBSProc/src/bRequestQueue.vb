@@ -10,7 +10,7 @@ Public Class bRequestQueue
     Inherits BusinessCommon
 
     ''' <summary>
-    ''' gModuleName is passed with each method's name to VSTLError whenever an exception is
+    ''' gModuleName is passed with each method's name to LANVOVEXError whenever an exception is
     ''' rethrown, so errors name the class they came from.
     ''' </summary>
     Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bRequestQueue"
@@ -502,7 +502,7 @@ Public Class bRequestQueue
             ' unlike the other fields, which use inline IIf checks.
             ApplicantBirthDate = GetDateFromDB(dr("ApplicantBirthDate"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -565,7 +565,7 @@ Public Class bRequestQueue
             dr("ApplicantPinCode") = IIf(ApplicantPinCode = 0, DBNull.Value, ApplicantPinCode)
             dr("ApplicantBirthDate") = GetDateForDB(ApplicantBirthDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -585,7 +585,7 @@ Public Class bRequestQueue
 EXITPROC:
             objData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -623,7 +623,7 @@ EXITPROC:
             End If
             InsertUpdateRecord = bAns
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -636,7 +636,7 @@ EXITPROC:
             Dim objData As New dRequestQueue
             IsReqeustPending = objData.IsReqeustPending(pAcNo, pRequestId)
         Catch ex As Exception
-            Throw VSTLError(ex, "IsReqeustPending", gModuleName)
+            Throw LANVOVEXError(ex, "IsReqeustPending", gModuleName)
         End Try
     End Function
 
@@ -649,7 +649,7 @@ EXITPROC:
             Dim objData As New dRequestQueue
             IsReqeustPendingForCustNo = objData.IsReqeustPendingForCustNo(pCustNo, pRequestId, pLoanType)
         Catch ex As Exception
-            Throw VSTLError(ex, "IsReqeustPending", gModuleName)
+            Throw LANVOVEXError(ex, "IsReqeustPending", gModuleName)
         End Try
     End Function
 
@@ -662,7 +662,7 @@ EXITPROC:
             Dim objData As New dRequestQueue
             GetRecordForCheque = objData.GetRecordForCheque
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForCheque", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordForCheque", gModuleName)
         End Try
     End Function
 End Class

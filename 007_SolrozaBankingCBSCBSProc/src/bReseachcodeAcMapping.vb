@@ -49,7 +49,7 @@ Public Class bReseachcodeAcMapping
                 ResearchCode = IIf(IsDBNull((.Rows(0)("ResearchCode"))) = True, 0, .Rows(0)("ResearchCode"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -60,7 +60,7 @@ Public Class bReseachcodeAcMapping
                 .Rows(0)("ResearchCode") = IIf(ResearchCode = 0, DBNull.Value, ResearchCode)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -71,7 +71,7 @@ Public Class bReseachcodeAcMapping
             Return rsTemp
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
         Return Nothing
     End Function
@@ -91,7 +91,7 @@ Public Class bReseachcodeAcMapping
             FillProperties()
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -127,7 +127,7 @@ Public Class bReseachcodeAcMapping
             Return rslt
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 

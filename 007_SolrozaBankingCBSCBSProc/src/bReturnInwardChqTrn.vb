@@ -195,7 +195,7 @@ Public Class bReturnInwardChqTrn
             DespatchAutho = IIf(IsDBNull(dr("DespatchAutho")) = True, 0, dr("DespatchAutho"))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
 
     End Sub
@@ -227,7 +227,7 @@ Public Class bReturnInwardChqTrn
             dr("DespatchAutho") = IIf(DespatchAutho = 0, System.DBNull.Value, DespatchAutho)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
 
     End Sub
@@ -251,7 +251,7 @@ Public Class bReturnInwardChqTrn
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
 
     End Function
@@ -298,7 +298,7 @@ Public Class bReturnInwardChqTrn
             Return Retval
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
 
     End Function

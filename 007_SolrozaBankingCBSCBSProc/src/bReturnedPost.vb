@@ -215,7 +215,7 @@ Public Class bReturnedPost
             ReverseAuthoDate = dr("ReverseAuthoDate")
             ReverseAuthorised = IIf(IsDBNull((dr("ReverseAuthorised"))) = True, 0, dr("ReverseAuthorised"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -244,7 +244,7 @@ Public Class bReturnedPost
             dr("ReverseAuthoDate") = IIf(IsDateNull(ReverseAuthoDate) = True, DBNull.Value, ReverseAuthoDate)
             dr("ReverseAuthorised") = ReverseAuthorised
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -260,7 +260,7 @@ Public Class bReturnedPost
             ' In a single-line If, both statements after the colon run only when a row was found.
             If rsMain.Rows.Count <> 0 Then FillProperties() : Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -285,7 +285,7 @@ Public Class bReturnedPost
             End If
             Return Ret
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -300,7 +300,7 @@ Public Class bReturnedPost
             ret = objReturnPost.GetListForReverseEntries(pBranchId, pSpr)
             Return ret
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForReverseEntries", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForReverseEntries", gModuleName)
         Finally
             objReturnPost = Nothing
         End Try
@@ -314,7 +314,7 @@ Public Class bReturnedPost
             ret = objReturnPost.GetListToAuthoriseReturnPost(pBranchId, pSpr)
             Return ret
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToAuthoriseReturnPost", gModuleName)
+            Throw LANVOVEXError(ex, "GetListToAuthoriseReturnPost", gModuleName)
         Finally
             objReturnPost = Nothing
         End Try
@@ -327,7 +327,7 @@ Public Class bReturnedPost
             ret = objReturnPost.GetListToAuthoriseReverseEntries(pBranchId, pSpr)
             Return ret
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToAuthoriseReverseEntries", gModuleName)
+            Throw LANVOVEXError(ex, "GetListToAuthoriseReverseEntries", gModuleName)
         Finally
             objReturnPost = Nothing
         End Try
@@ -349,7 +349,7 @@ Public Class bReturnedPost
                 Return InsertUpdateRecord(DataUpdateEnum.UpdateMode)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "PassRejectForReturnPost", gModuleName)
+            Throw LANVOVEXError(ex, "PassRejectForReturnPost", gModuleName)
         End Try
     End Function
 
@@ -373,7 +373,7 @@ Public Class bReturnedPost
                 Return InsertUpdateRecord(DataUpdateEnum.UpdateMode)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "PassRejectForReversePost", gModuleName)
+            Throw LANVOVEXError(ex, "PassRejectForReversePost", gModuleName)
         End Try
     End Function
 
@@ -388,7 +388,7 @@ Public Class bReturnedPost
                 Return InsertUpdateRecord(DataUpdateEnum.UpdateMode)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkEntryAsReverse", gModuleName)
+            Throw LANVOVEXError(ex, "MarkEntryAsReverse", gModuleName)
         End Try
     End Function
 

@@ -173,7 +173,7 @@ Public Class bRiskCategoryHistory
         Try
             With rsMain
                 ' AutoNo has no DBNull fallback, so a null here fails the conversion and is
-                ' rethrown through VSTLError. Every other numeric column reads a null as 0.
+                ' rethrown through LANVOVEXError. Every other numeric column reads a null as 0.
                 AutoNo = .Rows(0).Item("AutoNo")                                    'int
                 AcNo = IIf(IsDBNull(.Rows(0).Item("AcNo")), 0, .Rows(0).Item("AcNo"))                  'bigint
                 OldDrRiskCategory = IIf(IsDBNull(.Rows(0).Item("OldDrRiskCategory")), 0, .Rows(0).Item("OldDrRiskCategory"))     'smallint
@@ -192,7 +192,7 @@ Public Class bRiskCategoryHistory
                 DailyAuto = IIf(IsDBNull(.Rows(0).Item("DailyAuto")), 0, .Rows(0).Item("DailyAuto"))                      'int
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -221,7 +221,7 @@ Public Class bRiskCategoryHistory
                 .Rows(0).Item("DailyAuto") = DailyAuto                      'int
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -239,7 +239,7 @@ Public Class bRiskCategoryHistory
             End If
             objData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -272,7 +272,7 @@ Public Class bRiskCategoryHistory
 
             objData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 

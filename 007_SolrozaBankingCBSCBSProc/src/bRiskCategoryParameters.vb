@@ -164,7 +164,7 @@ Public Class bRiskCategoryParameters
                 BaseType = CShort(IIf(IsDBNull(.Rows(0).Item("BaseType")), 0, .Rows(0).Item("BaseType")))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, mProcName, gModuleName)
+            Throw LANVOVEXError(ex, mProcName, gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -189,7 +189,7 @@ Public Class bRiskCategoryParameters
                 .Rows(0).Item("BaseType") = BaseType
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, mProcName, gModuleName)
+            Throw LANVOVEXError(ex, mProcName, gModuleName)
         End Try
     End Sub
 
@@ -213,7 +213,7 @@ Public Class bRiskCategoryParameters
             End If
             rsData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, mProcName, gModuleName)
+            Throw LANVOVEXError(ex, mProcName, gModuleName)
         End Try
     End Function
 
@@ -254,7 +254,7 @@ Public Class bRiskCategoryParameters
             End If
             rsData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, mProcName, gModuleName)
+            Throw LANVOVEXError(ex, mProcName, gModuleName)
         End Try
     End Function
 
@@ -364,7 +364,7 @@ Public Class bRiskCategoryParameters
                 End With
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, mProcName, gModuleName)
+            Throw LANVOVEXError(ex, mProcName, gModuleName)
         End Try
     End Sub
 
@@ -559,7 +559,7 @@ Public Class bRiskCategoryParameters
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, mProcName, gModuleName)
+            Throw LANVOVEXError(ex, mProcName, gModuleName)
         End Try
     End Function
 End Class

@@ -166,7 +166,7 @@ Public Class bRobberyTrn
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -197,7 +197,7 @@ Public Class bRobberyTrn
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -214,7 +214,7 @@ Public Class bRobberyTrn
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -241,7 +241,7 @@ Public Class bRobberyTrn
             Call FillRs()
             InsertUpdateRecord = objData.InsertUpdateRecord(rsMain)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -256,7 +256,7 @@ Public Class bRobberyTrn
         Try
             GetAutoNo = objData.GetAutoNo()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAutoNo", g_modName)
+            Throw LANVOVEXError(ex, "GetAutoNo", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -281,7 +281,7 @@ Public Class bRobberyTrn
                 PassReject = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "Pass", g_modName)
+            Throw LANVOVEXError(ex, "Pass", g_modName)
         Finally
             objData = Nothing
         End Try

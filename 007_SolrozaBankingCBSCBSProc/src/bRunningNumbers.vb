@@ -75,7 +75,7 @@ Public Class bRunningNumbers
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -96,7 +96,7 @@ Public Class bRunningNumbers
 
             InsertUpdateRecord = objData.InsertUpdateRecord(rsMain)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -105,7 +105,7 @@ Public Class bRunningNumbers
         Try
             NextNumber = objData.NextNumber(ItemCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "NextNumber", g_modName)
+            Throw LANVOVEXError(ex, "NextNumber", g_modName)
         End Try
     End Function
 

@@ -436,7 +436,7 @@ Partial Public Class bSTaxApplyLog
         Catch exp As Exception
             ' Each method wraps its error with its own function name and this module name and
             ' throws it on, so no error is swallowed in this class.
-            Throw VSTLError(exp, cFunctName, gModuleName)
+            Throw LANVOVEXError(exp, cFunctName, gModuleName)
         End Try
     End Sub
 
@@ -482,7 +482,7 @@ Partial Public Class bSTaxApplyLog
             dr("RefTable") = IIf(mvarRefTable = 0, DBNull.Value, mvarRefTable)
             dr("PLRefNo") = IIf(mvarPLRefNo = 0, DBNull.Value, mvarPLRefNo)
         Catch exp As Exception
-            Throw VSTLError(exp, cFunctName, gModuleName)
+            Throw LANVOVEXError(exp, cFunctName, gModuleName)
         End Try
     End Sub
 
@@ -504,7 +504,7 @@ Partial Public Class bSTaxApplyLog
                 GetRecord = True
             End If
         Catch exp As Exception
-            Throw VSTLError(exp, cFunctName, gModuleName)
+            Throw LANVOVEXError(exp, cFunctName, gModuleName)
         End Try
     End Function
 
@@ -546,7 +546,7 @@ Partial Public Class bSTaxApplyLog
             InsertUpdateRecord = vReturn
 
         Catch exp As Exception
-            Throw VSTLError(exp, cFunctName, gModuleName)
+            Throw LANVOVEXError(exp, cFunctName, gModuleName)
         End Try
     End Function
 
@@ -564,7 +564,7 @@ Partial Public Class bSTaxApplyLog
             GetListByRefDate_No = vReturn
             rs = Nothing
         Catch exp As Exception
-            Throw VSTLError(exp, cFunctName, gModuleName)
+            Throw LANVOVEXError(exp, cFunctName, gModuleName)
         End Try
     End Function
 
@@ -580,7 +580,7 @@ Partial Public Class bSTaxApplyLog
             DeleteRecordsByRefNo_Date = rs.DeleteRecordsByRefNo_Date(pBranchId, pRefNo, pRefDate)
             rs = Nothing
         Catch exp As Exception
-            Throw VSTLError(exp, cFunctName, gModuleName)
+            Throw LANVOVEXError(exp, cFunctName, gModuleName)
         End Try
     End Function
 
@@ -595,7 +595,7 @@ Partial Public Class bSTaxApplyLog
             DeleteRecordsByRefNo_Date_TaxCode = rs.DeleteRecordsByRefNo_Date_TaxCode(pBranchId, pRefNo, pRefDate, pTaxCode)
             rs = Nothing
         Catch exp As Exception
-            Throw VSTLError(exp, cFunctName, gModuleName)
+            Throw LANVOVEXError(exp, cFunctName, gModuleName)
         End Try
     End Function
 End Class

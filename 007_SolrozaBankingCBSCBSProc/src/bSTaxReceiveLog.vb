@@ -11,7 +11,7 @@ Public Class bSTaxReceiveLog
     Inherits [BusinessCommon]
 
     ''' <summary>
-    ''' Passed to VSTLError so wrapped exceptions name this class.
+    ''' Passed to LANVOVEXError so wrapped exceptions name this class.
     ''' </summary>
     Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bSTaxReceiveLog"
 
@@ -366,7 +366,7 @@ Public Class bSTaxReceiveLog
 
             Exit Sub
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -414,7 +414,7 @@ Public Class bSTaxReceiveLog
             dr("PLRefNo") = IIf(PLRefNo = 0, DBNull.Value, PLRefNo)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
 
     End Sub
@@ -430,7 +430,7 @@ Public Class bSTaxReceiveLog
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -460,14 +460,14 @@ Public Class bSTaxReceiveLog
             End If
 
             FillRs()
-            ' Returns the data layer's result. Errors are wrapped by VSTLError with this method's
+            ' Returns the data layer's result. Errors are wrapped by LANVOVEXError with this method's
             ' name and gModuleName.
             InsertUpdateRecord = lData.InsertUpdateRecord(rsMain)
             lData = Nothing
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -479,7 +479,7 @@ Public Class bSTaxReceiveLog
             lList = New dSTaxReceiveLog().GetListByRefDate_No(pBranchId, pRefDate, pRefNo)
             Return lList
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByRefDate_No", gModuleName)
+            Throw LANVOVEXError(ex, "GetListByRefDate_No", gModuleName)
         End Try
     End Function
 
@@ -487,7 +487,7 @@ Public Class bSTaxReceiveLog
         Try
             DeleteRecordsByRefNo_Date = New dSTaxReceiveLog().DeleteRecordsByRefNo_Date(pBranchId, pRefNo, pRefDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteRecordsByRefNo_Date", gModuleName)
+            Throw LANVOVEXError(ex, "DeleteRecordsByRefNo_Date", gModuleName)
         End Try
     End Function
 
@@ -499,7 +499,7 @@ Public Class bSTaxReceiveLog
         Try
             DeleteRecordsByRefNo_Date_TaxCode = New dSTaxReceiveLog().DeleteRecordsByRefNo_Date_TaxCode(pBranchId, pRefNo, pRefDate, pTaxCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteRecordsByRefNo_Date_TaxCode", gModuleName)
+            Throw LANVOVEXError(ex, "DeleteRecordsByRefNo_Date_TaxCode", gModuleName)
         End Try
     End Function
 

@@ -398,7 +398,7 @@ Public Class bSafeCustody
                 PatternDesc = Me.GetChargesDescr(Me.ChargesPattern)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -428,7 +428,7 @@ Public Class bSafeCustody
             If lblnExist = True Then Call FillProperties()
             InsertUpdateRecord = lblnExist
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -474,7 +474,7 @@ Public Class bSafeCustody
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
         End Try
     End Function
 
@@ -483,7 +483,7 @@ Public Class bSafeCustody
         Try
             Return lobjGen.GetUnAuthorisedList(pBranchId, pSpr)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedList", g_modName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedList", g_modName)
         End Try
     End Function
 
@@ -492,7 +492,7 @@ Public Class bSafeCustody
         Try
             Return lobjGen.GetDelUnAuthorisedList(pBranchId, pSpr)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDelUnAuthorisedList", g_modName)
+            Throw LANVOVEXError(ex, "GetDelUnAuthorisedList", g_modName)
         End Try
     End Function
 
@@ -520,7 +520,7 @@ Public Class bSafeCustody
                 ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0028")
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "Pass", g_modName)
+            Throw LANVOVEXError(ex, "Pass", g_modName)
         End Try
     End Function
     Public Function Reject(ByVal pBrCode As Integer, ByVal pReceiptNo As Double, ByVal pSupervisor As Integer) As Boolean
@@ -540,7 +540,7 @@ Public Class bSafeCustody
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "Reject", g_modName)
+            Throw LANVOVEXError(ex, "Reject", g_modName)
         End Try
     End Function
 
@@ -563,7 +563,7 @@ Public Class bSafeCustody
                 ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0028")
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "PassDelivery", g_modName)
+            Throw LANVOVEXError(ex, "PassDelivery", g_modName)
         End Try
     End Function
 
@@ -582,7 +582,7 @@ Public Class bSafeCustody
             End If
             Return lblnRtn
         Catch ex As Exception
-            Throw VSTLError(ex, "RejectDelivery", g_modName)
+            Throw LANVOVEXError(ex, "RejectDelivery", g_modName)
         End Try
     End Function
 
@@ -593,7 +593,7 @@ Public Class bSafeCustody
             lrsMain = lobjSfCust.GetListForDelivery(pBranchId)
             Return lrsMain
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForDelivery", g_modName)
+            Throw LANVOVEXError(ex, "GetListForDelivery", g_modName)
         End Try
     End Function
 
@@ -610,7 +610,7 @@ Public Class bSafeCustody
                 GetRecordforDelivery = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordforDelivery", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordforDelivery", g_modName)
         End Try
     End Function
 
@@ -643,7 +643,7 @@ Public Class bSafeCustody
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidAccount", g_modName)
+            Throw LANVOVEXError(ex, "IsValidAccount", g_modName)
         End Try
     End Function
 
@@ -683,7 +683,7 @@ Public Class bSafeCustody
             End Select
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCustodyCharges", g_modName)
+            Throw LANVOVEXError(ex, "GetCustodyCharges", g_modName)
         End Try
         Return decChg
     End Function
@@ -750,7 +750,7 @@ Public Class bSafeCustody
                 End With
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "genCustodyCharges", g_modName)
+            Throw LANVOVEXError(ex, "genCustodyCharges", g_modName)
         End Try
         Return lblnPosted
     End Function
@@ -785,7 +785,7 @@ Public Class bSafeCustody
                     End If
             End Select
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidMainForReturn", g_modName)
+            Throw LANVOVEXError(ex, "IsValidMainForReturn", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -809,7 +809,7 @@ Public Class bSafeCustody
             End If
             GetChargesDescr = lstrChgDescr
         Catch ex As Exception
-            Throw VSTLError(ex, "getChargesDescr", g_modName)
+            Throw LANVOVEXError(ex, "getChargesDescr", g_modName)
         Finally
             objChgMaster = Nothing
             objChgSubPattern = Nothing

@@ -3,7 +3,7 @@ Imports Solroza.Banking.CBS.Enums.EnumClass
 
 ''' <summary>
 ''' Business object for one salary-bag batch. The properties mirror the columns of the table that
-''' was loaded, and every data call is wrapped by VSTLError with the method name and gModuleName.
+''' was loaded, and every data call is wrapped by LANVOVEXError with the method name and gModuleName.
 ''' </summary>
 Public Class bSalaryBagDetails
     Inherits BusinessCommon
@@ -299,7 +299,7 @@ Public Class bSalaryBagDetails
         Catch ex As Exception
             ' Any failure, including one in FillProperties, reaches the caller as the wrapped
             ' error rather than as a False result.
-            Throw VSTLError(ex, "GetRecordByAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByAuto", gModuleName)
         Finally
             lDataAccess = Nothing
         End Try
@@ -319,7 +319,7 @@ Public Class bSalaryBagDetails
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             lDataAccess = Nothing
         End Try
@@ -347,7 +347,7 @@ Public Class bSalaryBagDetails
             FillRs()
             InsertUpdateRecord = lDataAccess.InsertUpdateRecord(rsMain)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             lDataAccess = Nothing
         End Try
@@ -360,7 +360,7 @@ Public Class bSalaryBagDetails
             GetList = lDataAccess.GetList(pBranchCode, pOrgCode, pAuthoInd)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             lDataAccess = Nothing
         End Try
@@ -378,7 +378,7 @@ Public Class bSalaryBagDetails
             GetList = lDataAccess.GetList(pBranchCode, pDeptCode, pOrgCode, pAuthoInd)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             lDataAccess = Nothing
         End Try
@@ -394,7 +394,7 @@ Public Class bSalaryBagDetails
             GetListForAuthorisation = lDataAccess.GetListForAuthorisation(pBranchCode, pSpr)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthorisation", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForAuthorisation", gModuleName)
         Finally
             lDataAccess = Nothing
         End Try
@@ -410,7 +410,7 @@ Public Class bSalaryBagDetails
             GetListForUploadEmpDetails = lDataAccess.GetListForUploadEmpDetails(pBranchCode, pDeptCode, pOrgCode, pWorkingDate)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForUploadEmpDetails", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForUploadEmpDetails", gModuleName)
         End Try
     End Function
 
@@ -424,7 +424,7 @@ Public Class bSalaryBagDetails
             GetListForPayment = lDataAccess.GetListForPayment(pBranchCode, pDeptCode, pOrgCode, pWorkingDate)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForPayment", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForPayment", gModuleName)
         End Try
     End Function
 

@@ -249,7 +249,7 @@ Public Class bSalaryBagEmpTransactions : Inherits BusinessCommon
             Return False
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByAuto", gModuleName)
 
         Finally
             clsData = Nothing
@@ -270,7 +270,7 @@ Public Class bSalaryBagEmpTransactions : Inherits BusinessCommon
             Return False
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByDailyAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByDailyAuto", gModuleName)
 
         Finally
             clsData = Nothing
@@ -291,7 +291,7 @@ Public Class bSalaryBagEmpTransactions : Inherits BusinessCommon
             Return False
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
 
         Finally
             clsData = Nothing
@@ -356,7 +356,7 @@ Public Class bSalaryBagEmpTransactions : Inherits BusinessCommon
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         End Try
     End Function
 
@@ -389,7 +389,7 @@ Public Class bSalaryBagEmpTransactions : Inherits BusinessCommon
             Return clsData.InsertUpdateRecord(rsMain)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 
         Finally
             clsData = Nothing
@@ -404,7 +404,7 @@ Public Class bSalaryBagEmpTransactions : Inherits BusinessCommon
             Return clsData1.GetList(pBranchCode, pOrgCode, pDeptCode, pRefNo)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
 
         Finally
             clsData1 = Nothing
@@ -419,7 +419,7 @@ Public Class bSalaryBagEmpTransactions : Inherits BusinessCommon
             Return clsData.GetListForUpload(pBranchCode, pOrgCode, pDeptCode, pRefNo)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForUpload", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForUpload", gModuleName)
 
         Finally
             clsData = Nothing
@@ -434,7 +434,7 @@ Public Class bSalaryBagEmpTransactions : Inherits BusinessCommon
             Return clsData.GetListForPayment(pBranchCode, pOrgCode, pDeptCode, pRefNo)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForPayment", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForPayment", gModuleName)
 
         Finally
             clsData = Nothing
@@ -534,7 +534,7 @@ Public Class bSalaryBagEmpTransactions : Inherits BusinessCommon
             clsData.UpdateStatusOfSalaryBagDetails()
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PostPayOrdersForSalaryBag", gModuleName)
+            Throw LANVOVEXError(ex, "PostPayOrdersForSalaryBag", gModuleName)
 
         Finally
             clsData = Nothing
@@ -608,7 +608,7 @@ Public Class bSalaryBagEmpTransactions : Inherits BusinessCommon
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PostPayorders", gModuleName)
+            Throw LANVOVEXError(ex, "PostPayorders", gModuleName)
         Finally
             mPayOrder = Nothing
         End Try
@@ -661,7 +661,7 @@ Public Class bSalaryBagEmpTransactions : Inherits BusinessCommon
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PostDebitVoucher", gModuleName)
+            Throw LANVOVEXError(ex, "PostDebitVoucher", gModuleName)
         Finally
 
             mDebitVoucher = Nothing

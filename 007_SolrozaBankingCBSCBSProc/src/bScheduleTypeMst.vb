@@ -158,7 +158,7 @@ Public Class bScheduleTypeMst
                     EntryOpr = IIf(IsDBNull(.Item("EntryOpr")), 0, .Item("EntryOpr"))
                     EntryNode = IIf(IsDBNull(.Item("EntryNode")), 0, .Item("EntryNode"))
                 Catch excp As Exception
-                    Throw VSTLError(excp, "FillProperties", gModuleName)
+                    Throw LANVOVEXError(excp, "FillProperties", gModuleName)
                 End Try
             End With
         End If
@@ -183,7 +183,7 @@ Public Class bScheduleTypeMst
                 .Item("EntryNode") = IIf(EntryNode = 0, System.DBNull.Value, EntryNode)
             End With
         Catch excp As Exception
-            Throw VSTLError(excp, "FillRs", gModuleName)
+            Throw LANVOVEXError(excp, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -199,7 +199,7 @@ Public Class bScheduleTypeMst
             FillProperties()
             Return True
         Catch excp As Exception
-            Throw VSTLError(excp, "GetRecord", gModuleName)
+            Throw LANVOVEXError(excp, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function GetRecordByAlphaCode(ByVal pAlphaCode As String) As Boolean
@@ -212,7 +212,7 @@ Public Class bScheduleTypeMst
             FillProperties()
             Return True
         Catch excp As Exception
-            Throw VSTLError(excp, "GetRecordByAlphaCode", gModuleName)
+            Throw LANVOVEXError(excp, "GetRecordByAlphaCode", gModuleName)
         End Try
     End Function
 
@@ -249,7 +249,7 @@ Public Class bScheduleTypeMst
                 ADDChangeHistory(9999, "scheduletypemst", "Code", CStr(Code), "New Code " & CStr(Code), Code, 0, EntryOpr, EntryOpr, 1, EntryNode, Code, 0)
             End If
         Catch excp As Exception
-            Throw VSTLError(excp, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(excp, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -258,7 +258,7 @@ Public Class bScheduleTypeMst
         Try
             GetList = objData.GetList()
         Catch excp As Exception
-            Throw VSTLError(excp, "GetList", gModuleName)
+            Throw LANVOVEXError(excp, "GetList", gModuleName)
         End Try
     End Function
 
@@ -312,7 +312,7 @@ Public Class bScheduleTypeMst
             End With
 
         Catch excp As Exception
-            Throw VSTLError(excp, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(excp, "RecordChanges", gModuleName)
         End Try
     End Sub
 End Class

@@ -12,7 +12,7 @@ Imports Solroza.Banking.CBS.Functions.clsFunctions
 Public Class bSecurityAuctionMst
     Inherits BusinessCommon
     ''' <summary>
-    ''' Passed as the module name to VSTLError in every error handler of this class.
+    ''' Passed as the module name to LANVOVEXError in every error handler of this class.
     ''' </summary>
     Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bSecurityAuctionMst"
 
@@ -479,13 +479,13 @@ Public Class bSecurityAuctionMst
                 mvarDailyAuto = IIf(IsDBNull(.Rows(0)("DailyAuto")), 0, .Rows(0)("DailyAuto"))
             End With
         Catch objException As Exception
-            Throw VSTLError(objException, "FillProperties", gModuleName)
+            Throw LANVOVEXError(objException, "FillProperties", gModuleName)
         End Try
     End Sub 'FillProperties
 
     ''' <summary>
     ''' Writes every field into row 0 of RsMain. The table must already hold a row, or the
-    ''' indexing fails and the error goes through VSTLError.
+    ''' indexing fails and the error goes through LANVOVEXError.
     ''' </summary>
     Private Sub FillRs()
         Try
@@ -538,7 +538,7 @@ Public Class bSecurityAuctionMst
 
             End With
         Catch objException As Exception
-            Throw VSTLError(objException, "FillRs", gModuleName)
+            Throw LANVOVEXError(objException, "FillRs", gModuleName)
         End Try
     End Sub 'FillRs
 
@@ -563,7 +563,7 @@ Public Class bSecurityAuctionMst
             objDSecurityAuctionMst = Nothing
 
         Catch objException As Exception
-            Throw VSTLError(objException, "GetRecord", gModuleName)
+            Throw LANVOVEXError(objException, "GetRecord", gModuleName)
         End Try
     End Function 'GetRecord
 
@@ -600,7 +600,7 @@ Public Class bSecurityAuctionMst
             objDSecurityAuctionMst = Nothing
 
         Catch objException As Exception
-            Throw VSTLError(objException, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(objException, "InsertUpdateRecord", gModuleName)
         Finally
             objDSecurityAuctionMst = Nothing
         End Try
@@ -623,7 +623,7 @@ Public Class bSecurityAuctionMst
             End If
             objDSecurityAuctionMst = Nothing
         Catch objException As Exception
-            Throw VSTLError(objException, "GetRecordByDailyAuto", gModuleName)
+            Throw LANVOVEXError(objException, "GetRecordByDailyAuto", gModuleName)
         End Try
     End Function
 

@@ -187,9 +187,9 @@ Public Class bSecurityCaption
             dRs = lObjAD.GetHTMLTagList(pSecurityBaseCode)
             GetHTMLTagList = dRs
         Catch ex As Exception
-            ' Rethrown through VSTLError with the routine and module name, so the source of the
+            ' Rethrown through LANVOVEXError with the routine and module name, so the source of the
             ' error can be traced.
-            Throw VSTLError(ex, conRoutine, g_modName)
+            Throw LANVOVEXError(ex, conRoutine, g_modName)
         Finally
             ' Clearing these locals does not affect the table already handed back to the caller.
             lObjAD = Nothing
@@ -213,7 +213,7 @@ Public Class bSecurityCaption
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, conRoutine, g_modName)
+            Throw LANVOVEXError(ex, conRoutine, g_modName)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef UpdateMode As DataUpdateEnum) As Boolean
@@ -244,7 +244,7 @@ Public Class bSecurityCaption
 
         FillRs()
         ' This routine has no Try block, so errors here reach the caller unwrapped, unlike the
-        ' other routines, which pass errors through VSTLError.
+        ' other routines, which pass errors through LANVOVEXError.
         mblnResult = lobjAD.InsertUpdateRecord(rsMain)
         lobjAD = Nothing
 
@@ -261,7 +261,7 @@ Public Class bSecurityCaption
             mVariableList = mobjVariableList.GetVariableList(pSecurityBaseCode)
             Return mVariableList
         Catch ex As Exception
-            Throw VSTLError(ex, conRoutine, g_modName)
+            Throw LANVOVEXError(ex, conRoutine, g_modName)
         Finally
             mobjVariableList = Nothing
             mVariableList = Nothing
@@ -277,7 +277,7 @@ Public Class bSecurityCaption
             mCaptionList = mobjCaptionList.GetCaptionList(pSecurityBaseCode)
             Return mCaptionList
         Catch ex As Exception
-            Throw VSTLError(ex, conRoutine, g_modName)
+            Throw LANVOVEXError(ex, conRoutine, g_modName)
         Finally
             mobjCaptionList = Nothing
             mCaptionList = Nothing

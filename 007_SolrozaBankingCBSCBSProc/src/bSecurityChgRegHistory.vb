@@ -192,7 +192,7 @@ Public Class bSecurityChgRegHistory
             Status = IIf(IsDBNull(dr("Status")), 0, dr("Status"))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -220,7 +220,7 @@ Public Class bSecurityChgRegHistory
             dr.Item("Status") = Status
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     Public Function GetRecord(ByVal lgAuto As Integer) As Boolean
@@ -238,7 +238,7 @@ Public Class bSecurityChgRegHistory
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef UpdateMode As Enums.EnumClass.DataUpdateEnum) As Boolean
@@ -276,7 +276,7 @@ Public Class bSecurityChgRegHistory
 
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -362,7 +362,7 @@ Public Class bSecurityChgRegHistory
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PassReject", gModuleName)
+            Throw LANVOVEXError(ex, "PassReject", gModuleName)
         End Try
         Return blnSuccess
     End Function
@@ -374,7 +374,7 @@ Public Class bSecurityChgRegHistory
             dsReturn = dAuthoLoanRelease.GetListForAuthorisation(lgBranchId, blnByCustNo)
             Return dsReturn
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthorisation", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForAuthorisation", gModuleName)
         End Try
     End Function
 
@@ -412,7 +412,7 @@ Public Class bSecurityChgRegHistory
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateCust_Limit_ChgRecd", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateCust_Limit_ChgRecd", gModuleName)
         End Try
     End Function
 End Class

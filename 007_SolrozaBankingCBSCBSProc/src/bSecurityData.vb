@@ -190,7 +190,7 @@ Public Class bSecurityData : Inherits BusinessCommon
             SecurityId = IIf(IsDBNull(dr.Item("SecurityId")), 0, dr.Item("SecurityId"))
             SecurityType = IIf(IsDBNull(dr.Item("SecurityType")), 0, dr.Item("SecurityType"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -215,7 +215,7 @@ Public Class bSecurityData : Inherits BusinessCommon
             dr.Item("SecurityId") = SecurityId
             dr.Item("SecurityType") = SecurityType
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -233,7 +233,7 @@ Public Class bSecurityData : Inherits BusinessCommon
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -263,7 +263,7 @@ Public Class bSecurityData : Inherits BusinessCommon
             If InsertUpdateRecord Then
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -278,7 +278,7 @@ Public Class bSecurityData : Inherits BusinessCommon
                 Return Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 
@@ -298,7 +298,7 @@ Public Class bSecurityData : Inherits BusinessCommon
                 Return Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList_SerialNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetList_SerialNo", gModuleName)
         End Try
     End Function
 
@@ -313,7 +313,7 @@ Public Class bSecurityData : Inherits BusinessCommon
             rsMain = objData.GetSecurityDataListForDisplay(pAcNo, pLimitNumber)
             Return rsMain
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSecurityDataListForDisplay", gModuleName)
+            Throw LANVOVEXError(ex, "GetSecurityDataListForDisplay", gModuleName)
         End Try
     End Function
 
@@ -328,7 +328,7 @@ Public Class bSecurityData : Inherits BusinessCommon
             rsMain = objData.GetSecurityDataList(pAcNo, pLimitNumber)
             Return rsMain
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSecurityDataListForDisplay", gModuleName)
+            Throw LANVOVEXError(ex, "GetSecurityDataListForDisplay", gModuleName)
         End Try
     End Function
 
@@ -349,7 +349,7 @@ Public Class bSecurityData : Inherits BusinessCommon
                 Return Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSecurityDataList", gModuleName)
+            Throw LANVOVEXError(ex, "GetSecurityDataList", gModuleName)
         End Try
     End Function
 
@@ -371,7 +371,7 @@ Public Class bSecurityData : Inherits BusinessCommon
             objSecNat = Nothing
             Return Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetInsuranceDetails", gModuleName)
+            Throw LANVOVEXError(ex, "GetInsuranceDetails", gModuleName)
         End Try
     End Function
 
@@ -380,7 +380,7 @@ Public Class bSecurityData : Inherits BusinessCommon
             Dim objData As New dSecurityData
             objData.DeleteSecurityDataWithoutLimit(pAcNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteSecurityDataWithoutLimit", gModuleName)
+            Throw LANVOVEXError(ex, "DeleteSecurityDataWithoutLimit", gModuleName)
         End Try
     End Function
 
@@ -389,7 +389,7 @@ Public Class bSecurityData : Inherits BusinessCommon
             Dim objData As New dSecurityData
             CloseMarkingForAcClose = objData.CloseMarkingForAcClose(pAcno, pLimitno)
         Catch ex As Exception
-            Throw VSTLError(ex, "CloseMarkingForAcClose", gModuleName)
+            Throw LANVOVEXError(ex, "CloseMarkingForAcClose", gModuleName)
         End Try
     End Function
 
@@ -408,7 +408,7 @@ Public Class bSecurityData : Inherits BusinessCommon
                 Return 0
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTotalSecurityAmtForSecId", gModuleName)
+            Throw LANVOVEXError(ex, "GetTotalSecurityAmtForSecId", gModuleName)
         Finally
         End Try
     End Function
@@ -465,7 +465,7 @@ Public Class bSecurityData : Inherits BusinessCommon
                 ChangeHistory.AddChanges(BranchCode, ISeqNo, "securitydata", "SecurityType", dr.Item("SecurityType") & "", "Old SecurityType :" & dr.Item("SecurityType") & "", SecurityType, "New SecurityType:" & SecurityType, Acno, 0, dateS, CorrOpr, 0, 0, CorrNode, DBNull.Value, Acno, LimitNumber, Nothing, Nothing)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         Finally
             ChangeHistory = Nothing
             RunNumObj = Nothing

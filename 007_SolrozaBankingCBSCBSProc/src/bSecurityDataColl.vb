@@ -62,7 +62,7 @@ Public Class bSecurityDataColl
             mcolSecDataColl = New Collection
 
         Catch errObj As Exception
-            Throw VSTLError(errObj, "Sub New", gModuleName)
+            Throw LANVOVEXError(errObj, "Sub New", gModuleName)
 
         End Try
 
@@ -81,7 +81,7 @@ Public Class bSecurityDataColl
             End If
 
         Catch errObj As Exception
-            Throw VSTLError(errObj, "RemoveContents", gModuleName)
+            Throw LANVOVEXError(errObj, "RemoveContents", gModuleName)
 
         End Try
     End Sub
@@ -109,7 +109,7 @@ Public Class bSecurityDataColl
             SecDataObj = Nothing
 
         Catch errObj As Exception
-            Throw VSTLError(errObj, "GetRecords", gModuleName)
+            Throw LANVOVEXError(errObj, "GetRecords", gModuleName)
 
         End Try
     End Sub
@@ -139,7 +139,7 @@ Public Class bSecurityDataColl
             SecDataObj = Nothing
 
         Catch errObj As Exception
-            Throw VSTLError(errObj, "GetRecord", gModuleName)
+            Throw LANVOVEXError(errObj, "GetRecord", gModuleName)
 
         End Try
     End Sub
@@ -167,7 +167,7 @@ Public Class bSecurityDataColl
             SecDataObj = Nothing
 
         Catch errObj As Exception
-            Throw VSTLError(errObj, "FillCollectionBySerialNo", gModuleName)
+            Throw LANVOVEXError(errObj, "FillCollectionBySerialNo", gModuleName)
 
         End Try
     End Sub
@@ -182,7 +182,7 @@ Public Class bSecurityDataColl
             Item = mcolSecDataColl.Item(Index)
 
         Catch errObj As Exception
-            Throw VSTLError(errObj, "Item", gModuleName)
+            Throw LANVOVEXError(errObj, "Item", gModuleName)
 
         End Try
     End Function
@@ -194,7 +194,7 @@ Public Class bSecurityDataColl
             Delete = True
 
         Catch errObj As Exception
-            Throw VSTLError(errObj, "Delete", gModuleName)
+            Throw LANVOVEXError(errObj, "Delete", gModuleName)
 
         End Try
     End Function
@@ -324,7 +324,7 @@ Public Class bSecurityDataColl
             InsertUpdateRecord = True
 
         Catch errObj As Exception
-            Throw VSTLError(errObj, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(errObj, "InsertUpdateRecord", gModuleName)
 
         End Try
     End Function
@@ -361,7 +361,7 @@ Public Class bSecurityDataColl
             Add = True
 
         Catch errObj As Exception
-            Throw VSTLError(errObj, "Add", gModuleName)
+            Throw LANVOVEXError(errObj, "Add", gModuleName)
 
         End Try
     End Function
@@ -369,7 +369,7 @@ Public Class bSecurityDataColl
         Try
             SecDataObj = New bSecurityData
         Catch errObj As Exception
-            Throw VSTLError(errObj, "GetRecord", gModuleName)
+            Throw LANVOVEXError(errObj, "GetRecord", gModuleName)
 
         End Try
     End Sub
@@ -427,7 +427,7 @@ Public Class bSecurityDataColl
             Next
             UpdateInsuranceMasterDtl = True
         Catch exp As Exception
-            Throw VSTLError(exp, "UpdateInsuranceMasterDtl", gModuleName)
+            Throw LANVOVEXError(exp, "UpdateInsuranceMasterDtl", gModuleName)
         End Try
     End Function
 
@@ -470,7 +470,7 @@ Public Class bSecurityDataColl
             Next
             UpdateInsuranceSlabDtl = True
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecord", gModuleName)
+            Throw LANVOVEXError(exp, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -491,7 +491,7 @@ Public Class bSecurityDataColl
             End If
             Exit Function
         Catch errObj As Exception
-            Throw VSTLError(errObj, "UpdateSecurityMaster", gModuleName)
+            Throw LANVOVEXError(errObj, "UpdateSecurityMaster", gModuleName)
         Finally
             ' Runs on both the normal and the error path.
             bSecurityMaster = Nothing

@@ -12,7 +12,7 @@ Imports System.Data.SqlClient
 ''' properties mirror the columns of the table held in rsMain.
 ''' </summary>
 Public Class bSecurityDataHistory
-    Inherits CBSProc.BusinessCommon
+    Inherits Solroza.Banking.CBS.CBSProc.BusinessCommon
 
     Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bSecurityDataHistory"
 #Region "      Properties"
@@ -222,8 +222,8 @@ Public Class bSecurityDataHistory
             CorrectionID = IIf(IsDBNull(dr("CorrectionID")), 0, dr("CorrectionID"))
             CorrDate = IIf(IsDBNull(dr("CorrDate")), DBNull.Value, dr("CorrDate"))
         Catch ex As Exception
-            ' Errors are rethrown through VSTLError, tagged with the method name and gModuleName.
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            ' Errors are rethrown through LANVOVEXError, tagged with the method name and gModuleName.
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     Private Sub FillRs()
@@ -257,7 +257,7 @@ Public Class bSecurityDataHistory
             ' back as DBNull.
             dr("CorrDate") = CorrDate
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -272,7 +272,7 @@ Public Class bSecurityDataHistory
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
 
         End Try
@@ -306,7 +306,7 @@ Public Class bSecurityDataHistory
 
             InsertUpdateRecord = rv
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
         End Try
     End Function
@@ -321,7 +321,7 @@ Public Class bSecurityDataHistory
                 GetList = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
 
         End Try
@@ -342,7 +342,7 @@ Public Class bSecurityDataHistory
                 GetList_SerialNo = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList_SerialNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetList_SerialNo", gModuleName)
         Finally
         End Try
     End Function
@@ -358,7 +358,7 @@ Public Class bSecurityDataHistory
             rsDBList = db.GetSecurityDataListForDisplay(pAcNo, pLimitNumber)
             GetSecurityDataListForDisplay = rsDBList
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSecurityDataListForDisplay", gModuleName)
+            Throw LANVOVEXError(ex, "GetSecurityDataListForDisplay", gModuleName)
         End Try
     End Function
     Public Function GetSecurityDataList(ByVal pAcNo As Double, ByVal pLimitNumber As Short) As DataTable
@@ -368,7 +368,7 @@ Public Class bSecurityDataHistory
             rsDBList = db.GetSecurityDataList(pAcNo, pLimitNumber)
             GetSecurityDataList = rsDBList
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSecurityDataListForDisplay", gModuleName)
+            Throw LANVOVEXError(ex, "GetSecurityDataListForDisplay", gModuleName)
         End Try
     End Function
 
@@ -385,7 +385,7 @@ Public Class bSecurityDataHistory
                 GetSecurityDataList = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSecurityDataList", gModuleName)
+            Throw LANVOVEXError(ex, "GetSecurityDataList", gModuleName)
         End Try
     End Function
 

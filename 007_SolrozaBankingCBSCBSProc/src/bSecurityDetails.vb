@@ -10,7 +10,7 @@ Imports Solroza.Banking.CBS.Enums
 Public Class bSecurityDetails
     Inherits BusinessCommon
     ''' <summary>
-    ''' Every method passes this to VSTLError with its own name, so a wrapped exception shows which
+    ''' Every method passes this to LANVOVEXError with its own name, so a wrapped exception shows which
     ''' class and method raised it.
     ''' </summary>
     Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bSecurityDetails"
@@ -846,7 +846,7 @@ Public Class bSecurityDetails
             CustNo = IIf(IsDBNull(dr("CustNo")), 0, dr("CustNo"))
             CustSecLineNo = IIf(IsDBNull(dr("CustSecLineNo")), 0, dr("CustSecLineNo"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
 
         End Try
     End Sub
@@ -951,7 +951,7 @@ Public Class bSecurityDetails
             dr("CustSecLineNo") = mvarCustSecLineNo
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
 
     End Sub
@@ -1003,7 +1003,7 @@ Public Class bSecurityDetails
             End If
             objDSecurityDetails = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -1034,7 +1034,7 @@ Public Class bSecurityDetails
                 GetList = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -1106,7 +1106,7 @@ Public Class bSecurityDetails
             InsertUpdateRecord = IsOk
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -1118,7 +1118,7 @@ Public Class bSecurityDetails
             objDSecurityDetails = New dLimit
             foundInPool = objDSecurityDetails.foundInPool(Acno, iDummyNode)
         Catch ex As Exception
-            Throw VSTLError(ex, "foundInPool", gModuleName)
+            Throw LANVOVEXError(ex, "foundInPool", gModuleName)
         End Try
 
     End Function
@@ -1159,7 +1159,7 @@ Public Class bSecurityDetails
                 IsValid = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -1176,7 +1176,7 @@ Public Class bSecurityDetails
             objDSecurityDetails = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Pass", gModuleName)
+            Throw LANVOVEXError(ex, "Pass", gModuleName)
         End Try
     End Function
 
@@ -1191,7 +1191,7 @@ Public Class bSecurityDetails
             Reject = ObjDSecurityDetails.Reject(AuthoId, iBranchId, Acno, iLmtNo, iSpr)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Reject", gModuleName)
+            Throw LANVOVEXError(ex, "Reject", gModuleName)
         End Try
     End Function
 

@@ -52,7 +52,7 @@ Public Class bSecurityDetailsColl
             mcolSecurityDt = New Collection
             MyInsuranceMst = New bInsuranceMaster
         Catch ex As Exception
-            Throw VSTLError(ex, "Sub New", gModuleName)
+            Throw LANVOVEXError(ex, "Sub New", gModuleName)
         End Try
     End Sub
 #End Region
@@ -91,7 +91,7 @@ Public Class bSecurityDetailsColl
             End If
             oSecurityDet = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecords", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecords", gModuleName)
         End Try
     End Sub
     'Fill all the values in a collection
@@ -150,7 +150,7 @@ Public Class bSecurityDetailsColl
             ' again.
             blnInsUpdInPool = False
         Catch ex As Exception
-            Throw VSTLError(ex, "FillCollection", gModuleName)
+            Throw LANVOVEXError(ex, "FillCollection", gModuleName)
         End Try
     End Sub
     'Delete the collection
@@ -164,7 +164,7 @@ Public Class bSecurityDetailsColl
                 Next var
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveContents", gModuleName)
+            Throw LANVOVEXError(ex, "RemoveContents", gModuleName)
         End Try
     End Sub
     'Return the given item
@@ -178,7 +178,7 @@ Public Class bSecurityDetailsColl
             End If
             Item = mcolSecurityDt.Item(Index)
         Catch ex As Exception
-            Throw VSTLError(ex, "Item", gModuleName)
+            Throw LANVOVEXError(ex, "Item", gModuleName)
         End Try
     End Function
     'Delete the given item
@@ -188,7 +188,7 @@ Public Class bSecurityDetailsColl
             mcolSecurityDt.Remove(CInt(Index))
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "Delete", gModuleName)
+            Throw LANVOVEXError(ex, "Delete", gModuleName)
         End Try
     End Function
     'Add records in the collection
@@ -221,14 +221,14 @@ Public Class bSecurityDetailsColl
             objSecurityDetails = Nothing
             Add = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function NewSecurityDtlInit()
         Try
             MyObjSecDtl = New bSecurityDetails
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 

@@ -125,7 +125,7 @@ Public Class bSecurityMastDet
             ValueD = IIf(IsDBNull(dr("ValueD")), DBNull.Value, dr("ValueD"))
             Status = IIf(IsDBNull(dr("Status")), 0, dr("Status"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -146,7 +146,7 @@ Public Class bSecurityMastDet
             dr("ValueD") = IIf(IsDateNull(ValueD), DBNull.Value, ValueD)
             dr("Status") = Status
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -163,7 +163,7 @@ Public Class bSecurityMastDet
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef UpdateMode As DataUpdateEnum) As Boolean
@@ -194,7 +194,7 @@ Public Class bSecurityMastDet
             End If
             InsertUpdateRecord = blnResult
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function GetList(ByVal pSecurityId As Short) As DataTable
@@ -206,7 +206,7 @@ Public Class bSecurityMastDet
             End If
             Return Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -223,7 +223,7 @@ Public Class bSecurityMastDet
             End If
             Return Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList_SerialNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetList_SerialNo", gModuleName)
         End Try
     End Function
 
@@ -239,7 +239,7 @@ Public Class bSecurityMastDet
 
             GetSecurityDataListForDisplay = rsList
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSecurityDataListForDisplay", gModuleName)
+            Throw LANVOVEXError(ex, "GetSecurityDataListForDisplay", gModuleName)
         End Try
     End Function
 
@@ -253,7 +253,7 @@ Public Class bSecurityMastDet
             rsList = objData.GetSecurityDataList(pSecurityId)
             GetSecurityDataList = rsList
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSecurityDataListForDisplay", gModuleName)
+            Throw LANVOVEXError(ex, "GetSecurityDataListForDisplay", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -270,7 +270,7 @@ Public Class bSecurityMastDet
             End If
             Return Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSecurityDataList", gModuleName)
+            Throw LANVOVEXError(ex, "GetSecurityDataList", gModuleName)
         End Try
     End Function
     Public Function GetNextSerialNumber(ByVal pSecurityId As Short) As Integer
@@ -278,7 +278,7 @@ Public Class bSecurityMastDet
             Dim objData As New Solroza.Banking.CBS.CBSData.dSecurityMastDet
             Return objData.GetNextSerialNumber(pSecurityId)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextSerialNumber", gModuleName)
+            Throw LANVOVEXError(ex, "GetNextSerialNumber", gModuleName)
         End Try
     End Function
 End Class

@@ -34,7 +34,7 @@ Public Class bSecurityMastDetColl
             mcolSecDataColl = New Collection
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Sub New", gModuleName)
+            Throw LANVOVEXError(ex, "Sub New", gModuleName)
 
         End Try
     End Sub
@@ -63,7 +63,7 @@ Public Class bSecurityMastDetColl
                 Next
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveContents", gModuleName)
+            Throw LANVOVEXError(ex, "RemoveContents", gModuleName)
 
         End Try
     End Sub
@@ -91,7 +91,7 @@ Public Class bSecurityMastDetColl
 
             bSecDataObj = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecords", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecords", gModuleName)
 
         End Try
     End Sub
@@ -132,7 +132,7 @@ Public Class bSecurityMastDetColl
             ' Add fails from here on until InitSecDataObj is called again.
             SecDataObj = Nothing  'Clear the object
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
 
         End Try
     End Sub
@@ -169,7 +169,7 @@ Public Class bSecurityMastDetColl
             Next
             SecDataObj = Nothing  'Clear the object
         Catch ex As Exception
-            Throw VSTLError(ex, "FillCollectionBySerialNo", gModuleName)
+            Throw LANVOVEXError(ex, "FillCollectionBySerialNo", gModuleName)
 
         End Try
     End Sub
@@ -190,7 +190,7 @@ Public Class bSecurityMastDetColl
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Item", gModuleName)
+            Throw LANVOVEXError(ex, "Item", gModuleName)
 
         End Try
     End Function
@@ -207,7 +207,7 @@ Public Class bSecurityMastDetColl
             'Return success
             Delete = True
         Catch ex As Exception
-            Throw VSTLError(ex, "Delete", gModuleName)
+            Throw LANVOVEXError(ex, "Delete", gModuleName)
 
         End Try
     End Function
@@ -307,7 +307,7 @@ Public Class bSecurityMastDetColl
             End If
             InsertUpdateRecord = True
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 
         End Try
 
@@ -346,7 +346,7 @@ Public Class bSecurityMastDetColl
 
             Add = True
         Catch ex As Exception
-            Throw VSTLError(ex, "Add", gModuleName)
+            Throw LANVOVEXError(ex, "Add", gModuleName)
 
         End Try
     End Function
@@ -357,7 +357,7 @@ Public Class bSecurityMastDetColl
         Try
             SecDataObj = New bSecurityMastDet
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
 
         End Try
     End Sub
@@ -412,7 +412,7 @@ Public Class bSecurityMastDetColl
             UpdateInsuranceMasterDtl = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateInsuranceMasterDtl", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateInsuranceMasterDtl", gModuleName)
 
         End Try
 
@@ -470,7 +470,7 @@ Public Class bSecurityMastDetColl
             UpdateInsuranceSlabDtl = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
 
         End Try
     End Function

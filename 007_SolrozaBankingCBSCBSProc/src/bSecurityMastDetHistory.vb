@@ -108,7 +108,7 @@ Partial Public Class bSecurityMastDetHistory
             ValueD = IIf(IsDBNull(dr.Item("ValueD")), System.DBNull.Value, dr.Item("ValueD"))
             Status = IIf(IsDBNull(dr.Item("Status")), 0, dr.Item("Status"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     Private Sub FillRs()
@@ -129,7 +129,7 @@ Partial Public Class bSecurityMastDetHistory
             dr.Item("ValueD") = IIf(IsDateNull(ValueD), DBNull.Value, ValueD)
             dr.Item("Status") = Me.Status
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     Public Function GetRecord(ByVal pSecurityId As Integer, ByVal pSecBaseCode As Int16, ByVal pFieldNumber As Int16, ByVal pSerialNumber As Int16) As Boolean
@@ -140,7 +140,7 @@ Partial Public Class bSecurityMastDetHistory
             ' Returns False when no row matches, and the properties keep their previous values.
             If rsMain.Rows.Count > 0 Then FillProperties() : GetRecord = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef UpdateMode As DataUpdateEnum) As Boolean
@@ -166,7 +166,7 @@ Partial Public Class bSecurityMastDetHistory
             db = Nothing
             Return Result
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function GetList(ByVal pSecurityId As Int16) As DataTable
@@ -179,7 +179,7 @@ Partial Public Class bSecurityMastDetHistory
                 Return Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -197,7 +197,7 @@ Partial Public Class bSecurityMastDetHistory
                 Return Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList_SerialNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetList_SerialNo", gModuleName)
         End Try
     End Function
     Public Function GetSecurityDataListForDisplay(ByVal pAcNo As Double, ByVal pLimitNumber As Int16) As DataTable
@@ -209,7 +209,7 @@ Partial Public Class bSecurityMastDetHistory
             tblList = db.GetSecurityDataListForDisplay(pAcNo, pLimitNumber)
             Return tblList
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSecurityDataListForDisplay", gModuleName)
+            Throw LANVOVEXError(ex, "GetSecurityDataListForDisplay", gModuleName)
         End Try
     End Function
     Public Function GetSecurityDataList(ByVal pSecurityId As Int16) As DataTable
@@ -219,7 +219,7 @@ Partial Public Class bSecurityMastDetHistory
             tblList = db.GetSecurityDataList(pSecurityId)
             Return tblList
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSecurityDataListForDisplay", gModuleName)
+            Throw LANVOVEXError(ex, "GetSecurityDataListForDisplay", gModuleName)
         End Try
     End Function
 
@@ -237,7 +237,7 @@ Partial Public Class bSecurityMastDetHistory
                 Return Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSecurityDataList", gModuleName)
+            Throw LANVOVEXError(ex, "GetSecurityDataList", gModuleName)
         End Try
     End Function
     Public Function GetNextSerialNumber(ByVal pSecurityId As Int16) As Integer
@@ -245,7 +245,7 @@ Partial Public Class bSecurityMastDetHistory
             Dim db As New dSecurityMastDetHistory
             Return db.GetNextSerialNumber(pSecurityId)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextSerialNumber", gModuleName)
+            Throw LANVOVEXError(ex, "GetNextSerialNumber", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -286,7 +286,7 @@ Partial Public Class bSecurityMastDetHistory
             End If
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "ReverseOldSecurityMastDetValues", gModuleName)
+            Throw LANVOVEXError(ex, "ReverseOldSecurityMastDetValues", gModuleName)
         End Try
     End Function
 End Class

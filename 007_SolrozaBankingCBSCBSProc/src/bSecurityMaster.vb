@@ -230,7 +230,7 @@ Public Class bSecurityMaster
             MortgageNo = IIf(IsDBNull(rsTemp.Rows(0)("MortgageNo")), 0, rsTemp.Rows(0)("MortgageNo"))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         Finally
             rsTemp = Nothing
         End Try
@@ -263,7 +263,7 @@ Public Class bSecurityMaster
             rsTemp.Rows(0)("MortgageNo") = IIf(MortgageNo = 0, DBNull.Value, MortgageNo)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         Finally
             rsTemp = Nothing
         End Try
@@ -288,7 +288,7 @@ Public Class bSecurityMaster
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -306,7 +306,7 @@ Public Class bSecurityMaster
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordBySecurityID", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordBySecurityID", gModuleName)
         End Try
     End Function
 
@@ -383,7 +383,7 @@ Public Class bSecurityMaster
             Return lRowChanged
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -403,7 +403,7 @@ Public Class bSecurityMaster
 
             Return ltable
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSecurityDataList", gModuleName)
+            Throw LANVOVEXError(ex, "GetSecurityDataList", gModuleName)
         End Try
 
     End Function
@@ -412,7 +412,7 @@ Public Class bSecurityMaster
         Try
             Return lDsObj.GetNextSecurityID()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextSecurityID", gModuleName)
+            Throw LANVOVEXError(ex, "GetNextSecurityID", gModuleName)
         End Try
 
     End Function
@@ -421,7 +421,7 @@ Public Class bSecurityMaster
         Try
             Return lDsObj.GetUnauthorisedRecord()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextSecurityID", gModuleName)
+            Throw LANVOVEXError(ex, "GetNextSecurityID", gModuleName)
         End Try
 
     End Function
@@ -500,7 +500,7 @@ Public Class bSecurityMaster
 
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidSecurity", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidSecurity", gModuleName)
         Finally
             lDSObjSecurityMaster = Nothing
             rsSecMastList = Nothing
@@ -617,7 +617,7 @@ Public Class bSecurityMaster
             Return lRowchange
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         Finally
             lRunningNumbersBAO = Nothing
             lChangeHist = Nothing
@@ -657,7 +657,7 @@ Public Class bSecurityMaster
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ReverseOldSecurityMastValues", gModuleName)
+            Throw LANVOVEXError(ex, "ReverseOldSecurityMastValues", gModuleName)
         Finally
             lChangehist = Nothing
             lRsHistory = Nothing
@@ -688,7 +688,7 @@ Public Class bSecurityMaster
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Reject", gModuleName)
+            Throw LANVOVEXError(ex, "Reject", gModuleName)
         Finally
             lSecMastDetHist = Nothing
         End Try

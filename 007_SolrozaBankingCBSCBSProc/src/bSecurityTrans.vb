@@ -180,7 +180,7 @@ Public Class bSecurityTrans : Inherits BusinessCommon
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
 
     End Sub
@@ -208,7 +208,7 @@ Public Class bSecurityTrans : Inherits BusinessCommon
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
 
     End Sub
@@ -229,7 +229,7 @@ Public Class bSecurityTrans : Inherits BusinessCommon
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
 
     End Function
@@ -247,7 +247,7 @@ Public Class bSecurityTrans : Inherits BusinessCommon
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordBySecurityID", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordBySecurityID", gModuleName)
         End Try
     End Function
 
@@ -285,7 +285,7 @@ Public Class bSecurityTrans : Inherits BusinessCommon
             objSecurityMaster = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
 
     End Function
@@ -298,7 +298,7 @@ Public Class bSecurityTrans : Inherits BusinessCommon
             Return objSecurityTrans.GetUnauthorisedRecord(pTrnType)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnauthorisedRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetUnauthorisedRecord", gModuleName)
         End Try
 
     End Function
@@ -311,7 +311,7 @@ Public Class bSecurityTrans : Inherits BusinessCommon
             Return objSecurityTrans.IsValidForRelease(pSecurityId)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidForRelease", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidForRelease", gModuleName)
         End Try
 
     End Function

@@ -218,7 +218,7 @@ Public Class bSecurityValueUpdation
             NewValutionAmount = IIf(IsDBNull(dr.Item("ValutionAmount")), 0, dr.Item("ValutionAmount"))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -250,7 +250,7 @@ Public Class bSecurityValueUpdation
             dr.Item("ValuationDate") = IIf(IsNothing(ValuationDate), DBNull.Value, ValuationDate)
             dr.Item("ValutionAmount") = IIf(NewValutionAmount = 0, 0, NewValutionAmount)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -266,7 +266,7 @@ Public Class bSecurityValueUpdation
             Else
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             rsTemp = Nothing
         End Try
@@ -298,7 +298,7 @@ Public Class bSecurityValueUpdation
             If InsertUpdateRecord = True Then FillProperties()
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             rsTemp = Nothing
         End Try
@@ -318,7 +318,7 @@ Public Class bSecurityValueUpdation
                 GetList = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         Finally
             rsTemp = Nothing
             rs = Nothing
@@ -350,7 +350,7 @@ Public Class bSecurityValueUpdation
                             ' OldValue and NewValue are strings, so VB converts them to numbers
                             ' here. Amount 100000 with old "50000" and new "65000" becomes 115000.
                             ' Text that is not numeric throws, and PassReject rethrows it through
-                            ' VSTLError after the revision row is already saved as authorised.
+                            ' LANVOVEXError after the revision row is already saved as authorised.
                             objLimit.Amount = objLimit.Amount + mvarNewValue - mvarOldValue
                             objLimit.StockValue = objLimit.StockValue + mvarNewValue - mvarOldValue
                             ' MarginPercentage is used as a fraction. A stock value of 200000 with
@@ -383,7 +383,7 @@ Public Class bSecurityValueUpdation
                 strError = GetBusinessMessage(BusinessResource.CommonResource, "Msg0028") & "|"
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "PassReject", g_modName)
+            Throw LANVOVEXError(ex, "PassReject", g_modName)
         End Try
     End Function
     Public Function GetValuationRecord(ByRef BranchID As Integer, ByRef pAcno As Double, ByRef pSecurityType As Integer) As Boolean
@@ -397,7 +397,7 @@ Public Class bSecurityValueUpdation
             Else
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetValuationRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetValuationRecord", g_modName)
         Finally
             rsTemp = Nothing
         End Try
@@ -425,7 +425,7 @@ Public Class bSecurityValueUpdation
             If InsertUpdateValuationRecord = True Then FillProperties()
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateValuationRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateValuationRecord", g_modName)
         Finally
             rsTemp = Nothing
         End Try

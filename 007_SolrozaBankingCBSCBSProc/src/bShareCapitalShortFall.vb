@@ -118,7 +118,7 @@ Public Class bShareCapitalShortFall
             mvarShareAmountRoundOff = IIf(IsDBNull(dr("RoundOff")), 0, dr("RoundOff"))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
 
     End Sub
@@ -140,7 +140,7 @@ Public Class bShareCapitalShortFall
             dr("RoundOff") = mvarShareAmountRoundOff
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
 
     End Sub
@@ -164,7 +164,7 @@ Public Class bShareCapitalShortFall
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
 
         End Try
     End Function
@@ -239,7 +239,7 @@ Public Class bShareCapitalShortFall
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     Public Function GetList() As DataTable
@@ -252,7 +252,7 @@ Public Class bShareCapitalShortFall
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
 
         End Try
     End Function
@@ -266,7 +266,7 @@ Public Class bShareCapitalShortFall
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByPatternNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetListByPatternNo", gModuleName)
 
         End Try
     End Function
@@ -339,7 +339,7 @@ Public Class bShareCapitalShortFall
 
             Exit Sub
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
     End Sub
 

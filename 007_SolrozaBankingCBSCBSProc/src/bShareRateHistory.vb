@@ -113,7 +113,7 @@ Public Class bShareRateHistory : Inherits BusinessCommon
 			End With
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "FillProperties", gModuleName)
+			Throw LANVOVEXError(ex, "FillProperties", gModuleName)
 		End Try
 	End Sub
 
@@ -136,7 +136,7 @@ Public Class bShareRateHistory : Inherits BusinessCommon
 			End With
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "FillRs", gModuleName)
+			Throw LANVOVEXError(ex, "FillRs", gModuleName)
 		End Try
 	End Sub
 
@@ -151,7 +151,7 @@ Public Class bShareRateHistory : Inherits BusinessCommon
 			End If
 			Exit Function
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetRecordByScriptCode_Date", gModuleName)
+			Throw LANVOVEXError(ex, "GetRecordByScriptCode_Date", gModuleName)
 		End Try
 	End Function
 
@@ -165,7 +165,7 @@ Public Class bShareRateHistory : Inherits BusinessCommon
 			End If
 			Exit Function
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetRecord", gModuleName)
+			Throw LANVOVEXError(ex, "GetRecord", gModuleName)
 		End Try
 	End Function
 
@@ -188,7 +188,7 @@ Public Class bShareRateHistory : Inherits BusinessCommon
 			InsertUpdateRecord = lgCheck
 			Exit Function
 		Catch ex As Exception
-			Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+			Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 		End Try
 	End Function
 	
@@ -199,7 +199,7 @@ Public Class bShareRateHistory : Inherits BusinessCommon
 			GetRateListForEntry = rsList
 			Exit Function
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetRateListForEntry", gModuleName)
+			Throw LANVOVEXError(ex, "GetRateListForEntry", gModuleName)
 		End Try
 	End Function
 	Public Function MakeRateEntries(ByVal vrEffDate As Object, ByVal lgOpr As Integer, ByVal strAuto_PriceList As String) As Boolean
@@ -253,7 +253,7 @@ Public Class bShareRateHistory : Inherits BusinessCommon
 			objRateHistory = Nothing
 			Exit Function
 		Catch ex As Exception
-			Throw VSTLError(ex, "MakeRateEntries", gModuleName)
+			Throw LANVOVEXError(ex, "MakeRateEntries", gModuleName)
 		End Try
 	End Function
 

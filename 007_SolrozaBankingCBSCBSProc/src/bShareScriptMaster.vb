@@ -6,7 +6,7 @@ Imports Solroza.Banking.CBS.CBSData
 ''' rsMain holds the loaded table, and only its row 0 is read or written.
 ''' </summary>
 Public Class bShareScriptMaster
-    Inherits CBSProc.BusinessCommon
+    Inherits Solroza.Banking.CBS.CBSProc.BusinessCommon
     Implements IDisposable
     Private disposed As Boolean = False
 
@@ -431,7 +431,7 @@ Public Class bShareScriptMaster
             SellingMargin = IIf(IsDBNull(dr("SellingMargin")), 0, dr("SellingMargin"))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -506,7 +506,7 @@ Public Class bShareScriptMaster
             dr("SellingMargin") = IIf(SellingMargin = 0, DBNull.Value, SellingMargin)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -525,7 +525,7 @@ Public Class bShareScriptMaster
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -571,7 +571,7 @@ Public Class bShareScriptMaster
             InsertUpdateRecord = blnRet
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
 
     End Function
@@ -591,7 +591,7 @@ Public Class bShareScriptMaster
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByScriptCode", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByScriptCode", gModuleName)
         End Try
     End Function
 
@@ -603,7 +603,7 @@ Public Class bShareScriptMaster
             Return New CBSData.dShareScriptMaster().GetListForAuthorisation(pBranchId, pSpr)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthorisation", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForAuthorisation", gModuleName)
         End Try
 
     End Function
@@ -654,7 +654,7 @@ Public Class bShareScriptMaster
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PassReject", gModuleName)
+            Throw LANVOVEXError(ex, "PassReject", gModuleName)
         End Try
     End Function
 
@@ -665,7 +665,7 @@ Public Class bShareScriptMaster
             Return New CBSData.dShareScriptMaster().GetScriptCodeList(mExchange)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetScriptCodeList", gModuleName)
+            Throw LANVOVEXError(ex, "GetScriptCodeList", gModuleName)
         End Try
     End Function
 
@@ -681,7 +681,7 @@ Public Class bShareScriptMaster
             Return New CBSData.dShareScriptMaster().SetLastPriceFromAscii(mPrice, mLastDate, mISIMCode)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "SetLastPriceFromAscii", gModuleName)
+            Throw LANVOVEXError(ex, "SetLastPriceFromAscii", gModuleName)
         End Try
 
     End Function
@@ -838,7 +838,7 @@ Public Class bShareScriptMaster
                 Exit Function
 
             Catch ex As Exception
-                Throw VSTLError(ex, "RecordChanges", gModuleName)
+                Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
             End Try
 
         Finally
@@ -897,7 +897,7 @@ Public Class bShareScriptMaster
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ReverseOldAgentValues", gModuleName)
+            Throw LANVOVEXError(ex, "ReverseOldAgentValues", gModuleName)
         Finally
             udtChngHis = Nothing
             dtCorrBatch = Nothing

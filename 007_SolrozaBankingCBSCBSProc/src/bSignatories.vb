@@ -135,7 +135,7 @@ Public Class bSignatories
             Me.CustNo = IIf(IsDBNull(dr("CustNo")), 0, dr("CustNo"))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     Private Sub FillRs()
@@ -158,7 +158,7 @@ Public Class bSignatories
             dr("CustNo") = Me.CustNo
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -175,7 +175,7 @@ Public Class bSignatories
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -209,7 +209,7 @@ Public Class bSignatories
             lgSignatories = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -228,7 +228,7 @@ Public Class bSignatories
 
             GetList = rsTemp
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 
@@ -245,7 +245,7 @@ Public Class bSignatories
 
             RemoveContents = lgSignatories.RemoveContents(AcnoID, SerialNumber)
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveContents", gModuleName)
+            Throw LANVOVEXError(ex, "RemoveContents", gModuleName)
         Finally
             lgSignatories = Nothing
         End Try
@@ -256,7 +256,7 @@ Public Class bSignatories
         Try
             DeleteRecord = lgSignatories.DeleteRecord(pBranchCode, lgAuto)
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteRecord", gModuleName)
+            Throw LANVOVEXError(ex, "DeleteRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -297,7 +297,7 @@ Public Class bSignatories
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ReverseSignatoriesDetails", gModuleName)
+            Throw LANVOVEXError(ex, "ReverseSignatoriesDetails", gModuleName)
         End Try
     End Function
 
@@ -306,7 +306,7 @@ Public Class bSignatories
             Dim lgSignatories As New dSignatories
             Return lgSignatories.GetValidSignatoriesList(pAcNo, pDepNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetValidSignatoriesList", gModuleName)
+            Throw LANVOVEXError(ex, "GetValidSignatoriesList", gModuleName)
         End Try
     End Function
 End Class

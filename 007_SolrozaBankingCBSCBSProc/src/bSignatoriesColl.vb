@@ -38,22 +38,22 @@ Public Class bSignatoriesColl
 
     Private Sub FillProperties()
         Try
-            ' Raises an error, wrapped by VSTLError, when rsMain is Nothing or has no rows.
+            ' Raises an error, wrapped by LANVOVEXError, when rsMain is Nothing or has no rows.
             dr = rsMain.Rows(0)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
     Private Sub FillRs()
 
         Try
-            ' Raises an error, wrapped by VSTLError, when rsMain is Nothing or has no rows.
+            ' Raises an error, wrapped by LANVOVEXError, when rsMain is Nothing or has no rows.
             dr = rsMain.Rows(0)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -86,7 +86,7 @@ Public Class bSignatoriesColl
             FillCollection(dt)
             objSig = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecords", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecords", gModuleName)
         End Try
 
     End Sub
@@ -115,7 +115,7 @@ Public Class bSignatoriesColl
                 Next
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "FillCollection", gModuleName)
+            Throw LANVOVEXError(ex, "FillCollection", gModuleName)
         End Try
     End Sub
 
@@ -142,7 +142,7 @@ Public Class bSignatoriesColl
                 Next
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveContents", gModuleName)
+            Throw LANVOVEXError(ex, "RemoveContents", gModuleName)
         End Try
     End Sub
 
@@ -162,7 +162,7 @@ Public Class bSignatoriesColl
 
             Return mcolSignatories.Item(Index)
         Catch ex As Exception
-            Throw VSTLError(ex, "Item", gModuleName)
+            Throw LANVOVEXError(ex, "Item", gModuleName)
         End Try
     End Function
 
@@ -179,7 +179,7 @@ Public Class bSignatoriesColl
             mcolSignatories.Remove(Index)
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "Delete", gModuleName)
+            Throw LANVOVEXError(ex, "Delete", gModuleName)
         End Try
     End Function
 
@@ -237,7 +237,7 @@ Public Class bSignatoriesColl
             objSignatories = Nothing
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "Add", gModuleName)
+            Throw LANVOVEXError(ex, "Add", gModuleName)
         End Try
     End Function
 
@@ -364,7 +364,7 @@ Public Class bSignatoriesColl
 
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "Save", gModuleName)
+            Throw LANVOVEXError(ex, "Save", gModuleName)
         End Try
     End Function
 

@@ -251,7 +251,7 @@ Public Class bSignatures
 			PrevAuto = CInt(IIf(IsDBNull(dr.Item("PrevAuto")), 0, dr.Item("PrevAuto")))
 			EmpCode = CStr(IIf(IsDBNull(dr.Item("EmpCode")), "", dr.Item("EmpCode")))
 		Catch ex As Exception
-			Throw VSTLError(ex, "FillProperties", gModuleName)
+			Throw LANVOVEXError(ex, "FillProperties", gModuleName)
 		Finally
 
 		End Try
@@ -309,7 +309,7 @@ Public Class bSignatures
 				dr.Item("EmpCode") = EmpCode.Trim
 			End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "FillRs", gModuleName)
+			Throw LANVOVEXError(ex, "FillRs", gModuleName)
 		End Try
 	End Sub
 
@@ -317,7 +317,7 @@ Public Class bSignatures
 	Public Sub SaveAll()
 		Try
 		Catch ex As Exception
-			Throw VSTLError(ex, "SaveAll", gModuleName)
+			Throw LANVOVEXError(ex, "SaveAll", gModuleName)
 		End Try
 	End Sub
 
@@ -339,7 +339,7 @@ Public Class bSignatures
 				iStartPtr = iStartPtr + conChunkSize
 			Loop
 		Catch ex As Exception
-			Throw VSTLError(ex, "FillRsWithImages", gModuleName)
+			Throw LANVOVEXError(ex, "FillRsWithImages", gModuleName)
 		End Try
 	End Sub
 
@@ -375,7 +375,7 @@ Public Class bSignatures
 			Loop
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "FillImageFromRS", gModuleName)
+			Throw LANVOVEXError(ex, "FillImageFromRS", gModuleName)
 		End Try
 	End Sub
 
@@ -413,7 +413,7 @@ Public Class bSignatures
 
 
 		Catch ex As Exception
-			Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+			Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 		Finally
 			db = Nothing
 		End Try
@@ -454,7 +454,7 @@ Public Class bSignatures
 				IsValid = False
 			End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "IsValid", gModuleName)
+			Throw LANVOVEXError(ex, "IsValid", gModuleName)
 		End Try
 	End Function
 
@@ -463,7 +463,7 @@ Public Class bSignatures
 			Dim db As New dSignatures
 			Return db.GetList(iAcno)
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetList", gModuleName)
+			Throw LANVOVEXError(ex, "GetList", gModuleName)
 		End Try
 	End Function
 	Function GetRecordByCustID(ByVal pCustNo As Integer) As Boolean
@@ -476,7 +476,7 @@ Public Class bSignatures
 				Return True
 			End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetRecordByCustID", gModuleName)
+			Throw LANVOVEXError(ex, "GetRecordByCustID", gModuleName)
 		End Try
 	End Function
 
@@ -488,7 +488,7 @@ Public Class bSignatures
 				Return True
 			End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetRecordByCustID", gModuleName)
+			Throw LANVOVEXError(ex, "GetRecordByCustID", gModuleName)
 		End Try
 	End Function
 
@@ -501,7 +501,7 @@ Public Class bSignatures
 				Return True
 			End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetRecordByUserID", gModuleName)
+			Throw LANVOVEXError(ex, "GetRecordByUserID", gModuleName)
 		End Try
 	End Function
 
@@ -514,7 +514,7 @@ Public Class bSignatures
 				Return True
 			End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetRecordByAcNo", gModuleName)
+			Throw LANVOVEXError(ex, "GetRecordByAcNo", gModuleName)
 		End Try
 	End Function
 
@@ -526,7 +526,7 @@ Public Class bSignatures
 			rsTemp = db.GetSignaturewithout(vDate)
 			GetSignaturewithout = rsTemp
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetSignaturewithout", gModuleName)
+			Throw LANVOVEXError(ex, "GetSignaturewithout", gModuleName)
 		End Try
 	End Function
 
@@ -537,7 +537,7 @@ Public Class bSignatures
 			db = New dSignatures
 			GetSignaturewithoutRep = db.GetSignaturewithoutRep(blndata, mBranchCode, vDate, pblBankName, pblBranchName, pblCityName, userid, terminalid, workingdate)
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetSignaturewithoutRep", gModuleName)
+			Throw LANVOVEXError(ex, "GetSignaturewithoutRep", gModuleName)
 		End Try
 	End Function
 
@@ -546,7 +546,7 @@ Public Class bSignatures
 			Dim db As New dSignatures
 			Return db.GetAuthorisedList(pBranchCode, pSigType, pSpr)
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetAuthorisedList", gModuleName)
+			Throw LANVOVEXError(ex, "GetAuthorisedList", gModuleName)
 		End Try
 	End Function
 
@@ -561,7 +561,7 @@ Public Class bSignatures
 			db = Nothing
 		Catch ex As Exception
 			db = Nothing
-			Throw VSTLError(ex, "GetShaheenRep", gModuleName)
+			Throw LANVOVEXError(ex, "GetShaheenRep", gModuleName)
 		End Try
 
 	End Function
@@ -697,7 +697,7 @@ Public Class bSignatures
 				strError = "Record Not Found|"
 			End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "PassSignatures", gModuleName)
+			Throw LANVOVEXError(ex, "PassSignatures", gModuleName)
 		Finally
 			' The tables are cleared and disposed even after an early exit or an error.
 			If Not rsOldPhoto Is Nothing Then
@@ -831,7 +831,7 @@ Public Class bSignatures
 				strError = "Record Not Found|"
 			End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "PassEmpCodeSignatures", gModuleName)
+			Throw LANVOVEXError(ex, "PassEmpCodeSignatures", gModuleName)
 		Finally
 			If Not rsOldPhoto Is Nothing Then
 				rsOldPhoto.Rows.Clear()
@@ -962,7 +962,7 @@ Public Class bSignatures
 				strError = "Record Not Found|"
 			End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "PassUserId", gModuleName)
+			Throw LANVOVEXError(ex, "PassUserId", gModuleName)
 		Finally
 			If Not rsOldPhoto Is Nothing Then
 				rsOldPhoto.Rows.Clear()
@@ -993,7 +993,7 @@ Public Class bSignatures
 			IsSignatoriesPhotoSignUnAuthorised = db.IsSignatoriesPhotoSignUnAuthorised(pUserID)
 			db = Nothing
 		Catch ex As Exception
-			Throw VSTLError(ex, "IsSignatoriesPhotoSignUnAuthorised", gModuleName)
+			Throw LANVOVEXError(ex, "IsSignatoriesPhotoSignUnAuthorised", gModuleName)
 		End Try
 	End Function
 
@@ -1003,7 +1003,7 @@ Public Class bSignatures
 			IsSignatoriesPhotoSignUnAuthorised = db.IsSignatoriesPhotoSignUnAuthorised(pAcNo, pEmpCode)
 			db = Nothing
 		Catch ex As Exception
-			Throw VSTLError(ex, "IsSignatoriesPhotoSignUnAuthorised", gModuleName)
+			Throw LANVOVEXError(ex, "IsSignatoriesPhotoSignUnAuthorised", gModuleName)
 		End Try
 	End Function
 
@@ -1016,7 +1016,7 @@ Public Class bSignatures
 				Return True
 			End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetRecordByAcNo", gModuleName)
+			Throw LANVOVEXError(ex, "GetRecordByAcNo", gModuleName)
 		End Try
 	End Function
 
@@ -1024,7 +1024,7 @@ Public Class bSignatures
 		Try
 			Return New dSignatures().EmpSignatureExistsForAcNo(pAcNo)
 		Catch ex As Exception
-			Throw VSTLError(ex, "EmpSignatureExistsForAcNo", gModuleName)
+			Throw LANVOVEXError(ex, "EmpSignatureExistsForAcNo", gModuleName)
 		End Try
 	End Function
 
@@ -1033,7 +1033,7 @@ Public Class bSignatures
 		Try
 			rsTemp = New dSignatures().GetFirstEmpPhotoSignForAcNo(pAcNo)
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetFirstEmpPhotoSignForAcNo", gModuleName)
+			Throw LANVOVEXError(ex, "GetFirstEmpPhotoSignForAcNo", gModuleName)
 		End Try
 		Return rsTemp
 	End Function

@@ -39,7 +39,7 @@ Partial Public Class bSignaturesColl
         Try
 
             ' An index past the end returns a new empty bSignatures instead of raising. An index
-            ' below 1 still reaches Collection.Item, and its error is rethrown through VSTLError.
+            ' below 1 still reaches Collection.Item, and its error is rethrown through LANVOVEXError.
             If Index > mcolSignatures.Count() Then
                 Item = New bSignatures
                 Exit Function
@@ -48,7 +48,7 @@ Partial Public Class bSignaturesColl
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Item", g_modName)
+            Throw LANVOVEXError(ex, "Item", g_modName)
 
         End Try
 
@@ -62,7 +62,7 @@ Partial Public Class bSignaturesColl
             mcolSignatures.Remove(Index)
             Delete = True
         Catch ex As Exception
-            Throw VSTLError(ex, "Delete", g_modName)
+            Throw LANVOVEXError(ex, "Delete", g_modName)
         End Try
     End Function
     Public Function Add(ByVal pBranchCode As Integer, ByVal pCustId As Integer, ByVal pAcno As Double, ByVal pSignatoriesNo As Integer, ByVal pUserId As Integer, ByVal pName As String, ByVal pSign As Object, ByVal pPhoto As Object, Optional ByRef pOperator As Object = Nothing, Optional ByRef pSupervisor As Object = Nothing, Optional ByRef pAuthorised As Object = Nothing, Optional ByRef pAuthorisedDate As Object = Nothing, Optional ByRef pNodeId As Object = Nothing, Optional ByRef pStatus As Object = Nothing, Optional ByVal pPhotoFilePath As String = "", Optional ByVal pSignFilePath As String = "", Optional ByVal pEmpCode As String = "") As Boolean
@@ -113,7 +113,7 @@ Partial Public Class bSignaturesColl
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "Add", g_modName)
+            Throw LANVOVEXError(ex, "Add", g_modName)
         Finally
 
             objSignature = Nothing
@@ -197,7 +197,7 @@ Partial Public Class bSignaturesColl
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAcRecords", g_modName)
+            Throw LANVOVEXError(ex, "GetAcRecords", g_modName)
         Finally
             dAccounts = Nothing
 
@@ -209,7 +209,7 @@ Partial Public Class bSignaturesColl
             objSignature = New bSignatures
             FillUserCollection(pUserId)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUserRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetUserRecord", g_modName)
         Finally
             objSignature = Nothing
         End Try
@@ -228,7 +228,7 @@ Partial Public Class bSignaturesColl
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveContents", g_modName)
+            Throw LANVOVEXError(ex, "RemoveContents", g_modName)
 
         Finally
 
@@ -264,7 +264,7 @@ Partial Public Class bSignaturesColl
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillIndividualColl", g_modName)
+            Throw LANVOVEXError(ex, "FillIndividualColl", g_modName)
         Finally
             objSignatures = Nothing
 
@@ -465,7 +465,7 @@ Partial Public Class bSignaturesColl
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillSignatoriesColl", g_modName)
+            Throw LANVOVEXError(ex, "FillSignatoriesColl", g_modName)
         Finally
 
             If Not objSignatoriesColl Is Nothing Then objSignatoriesColl.Dispose()
@@ -501,7 +501,7 @@ Partial Public Class bSignaturesColl
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillUserCollection", g_modName)
+            Throw LANVOVEXError(ex, "FillUserCollection", g_modName)
         Finally
 
             objSignatures = Nothing
@@ -715,7 +715,7 @@ Partial Public Class bSignaturesColl
 
             Save = True
         Catch ex As Exception
-            Throw VSTLError(ex, "Save", g_modName)
+            Throw LANVOVEXError(ex, "Save", g_modName)
         Finally
             objSignatures = Nothing
             mavColl = Nothing
@@ -747,7 +747,7 @@ Partial Public Class bSignaturesColl
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CustomerIsDuplicate", g_modName)
+            Throw LANVOVEXError(ex, "CustomerIsDuplicate", g_modName)
         Finally
             dSignatures = Nothing
             If Not dData Is Nothing Then
@@ -776,7 +776,7 @@ Partial Public Class bSignaturesColl
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "SignatoriesIsDuplicate ", g_modName)
+            Throw LANVOVEXError(ex, "SignatoriesIsDuplicate ", g_modName)
 
         Finally
             dSignatures = Nothing
@@ -803,7 +803,7 @@ Partial Public Class bSignaturesColl
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "EmpSignsIsDuplicate ", g_modName)
+            Throw LANVOVEXError(ex, "EmpSignsIsDuplicate ", g_modName)
 
         Finally
             dSignatures = Nothing
@@ -831,7 +831,7 @@ Partial Public Class bSignaturesColl
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UserIsDuplicate ", g_modName)
+            Throw LANVOVEXError(ex, "UserIsDuplicate ", g_modName)
 
 
         Finally
@@ -1021,7 +1021,7 @@ Partial Public Class bSignaturesColl
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillCustSignPhoto", g_modName)
+            Throw LANVOVEXError(ex, "FillCustSignPhoto", g_modName)
         Finally
             objCustomerSignatures = Nothing
             objJoint = Nothing

@@ -139,7 +139,7 @@ Public Class bSkipcharges
 
       End With
     Catch ex As Exception
-      Throw VSTLError(ex, "FillProperties", gModuleName)
+      Throw LANVOVEXError(ex, "FillProperties", gModuleName)
     End Try
   End Sub
 
@@ -171,7 +171,7 @@ Public Class bSkipcharges
         .Rows(0)("Status") = IIf(mvarStatus = 0, DBNull.Value, mvarStatus)
       End With
     Catch ex As Exception
-      Throw VSTLError(ex, "FillRs", gModuleName)
+      Throw LANVOVEXError(ex, "FillRs", gModuleName)
     End Try
   End Sub
 
@@ -191,7 +191,7 @@ Public Class bSkipcharges
         GetRecord = True
       End If
     Catch ex As Exception
-      Throw VSTLError(ex, "GetRecord", gModuleName)
+      Throw LANVOVEXError(ex, "GetRecord", gModuleName)
     Finally
       ds = Nothing
     End Try
@@ -220,7 +220,7 @@ Public Class bSkipcharges
         InsertUpdateRecord = ds.InsertUpdateRecord(rsMain)
       End With
     Catch ex As Exception
-      Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+      Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
     Finally
       ds = Nothing
     End Try

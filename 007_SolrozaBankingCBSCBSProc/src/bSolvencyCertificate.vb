@@ -217,7 +217,7 @@ Public Class bSolvencyCertificate
             IsAuthorised = IIf(IsDBNull(dr("IsAuthorised")) = True, 0, dr("IsAuthorised"))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -245,14 +245,14 @@ Public Class bSolvencyCertificate
             dr("Status") = Status
             dr("IsAuthorised") = IsAuthorised
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
     Public Sub SaveAll()
         Try
         Catch ex As Exception
-            Throw VSTLError(ex, "SaveAll", gModuleName)
+            Throw LANVOVEXError(ex, "SaveAll", gModuleName)
         End Try
     End Sub
 
@@ -280,7 +280,7 @@ Public Class bSolvencyCertificate
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             objUser = Nothing
             objActMas = Nothing
@@ -312,7 +312,7 @@ Public Class bSolvencyCertificate
             If InsertUpdateRecord Then
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             ds = Nothing
         End Try
@@ -330,7 +330,7 @@ Public Class bSolvencyCertificate
                 GetList = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             rsTmp = Nothing
         End Try
@@ -342,7 +342,7 @@ Public Class bSolvencyCertificate
             ds = New dSolvencyCertificate()
             GetUnAutoriseList = ds.GetUnAuthorisedList(pBranchCode, pSpr)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAutoriseList", gModuleName)
+            Throw LANVOVEXError(ex, "GetUnAutoriseList", gModuleName)
         End Try
     End Function
     Public Function PassReject(ByVal pnSpr As Integer, ByVal pnAuto As Integer, ByVal pAuthoNode As Short, ByVal pntPassReject As TransactionPassRejectEnum) As Boolean
@@ -375,7 +375,7 @@ Public Class bSolvencyCertificate
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "PassReject", gModuleName)
+            Throw LANVOVEXError(ex, "PassReject", gModuleName)
         End Try
     End Function
     Public Function IsValid() As Boolean
@@ -404,7 +404,7 @@ Public Class bSolvencyCertificate
             End If
             IsValid = True
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         Finally
             objAcc = Nothing
         End Try

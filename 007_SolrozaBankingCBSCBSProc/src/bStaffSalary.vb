@@ -271,7 +271,7 @@ Public Class bStaffSalary
             RecurnCharges = IIf(IsDBNull(dr("RecurnCharges")), 0, dr("RecurnCharges"))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -316,7 +316,7 @@ Public Class bStaffSalary
             dr("ReturnChgPattern") = IIf(String.Concat(ReturnChgPattern, "").Trim = "", DBNull.Value, ReturnChgPattern)
             dr("RecurnCharges") = IIf(RecurnCharges = 0, DBNull.Value, RecurnCharges)
         Catch e As Exception
-            Throw VSTLError(e, "FillRs", gModuleName)
+            Throw LANVOVEXError(e, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -334,7 +334,7 @@ Public Class bStaffSalary
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function GetRecordByAuto(ByVal pAuto As Long) As Boolean
@@ -351,7 +351,7 @@ Public Class bStaffSalary
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByAuto", gModuleName)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef UpdateMode As DataUpdateEnum) As Boolean
@@ -379,14 +379,14 @@ Public Class bStaffSalary
             InsertUpdateRecord = rtn
 
         Catch e As Exception
-            Throw VSTLError(e, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(e, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     Public Function CheckFileStatus(pFileName As String) As Boolean
         Try
             Return New dStaffSalary().CheckFileStatus(pFileName)
         Catch e As Exception
-            Throw VSTLError(e, "CheckFileStatus", gModuleName)
+            Throw LANVOVEXError(e, "CheckFileStatus", gModuleName)
         End Try
     End Function
 
@@ -395,7 +395,7 @@ Public Class bStaffSalary
             Return New dStaffSalary().GetNewAcNo(pAcno)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNewAcNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetNewAcNo", gModuleName)
         End Try
     End Function
 
@@ -410,7 +410,7 @@ Public Class bStaffSalary
             GetRSUnAutho = objStaff.GetRSUnAutho(pFileType, pSpr, pBranchCode, pStDate, pEndDate)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRSUnAutho", gModuleName)
+            Throw LANVOVEXError(ex, "GetRSUnAutho", gModuleName)
         End Try
     End Function
 
@@ -422,7 +422,7 @@ Public Class bStaffSalary
             UpdateUnAutho = objStaff.UpdateUnAutho(pFileType, pSpr, pBranchCode, pStDate, pEndDate)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateUnAutho", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateUnAutho", gModuleName)
         End Try
     End Function
 
@@ -432,7 +432,7 @@ Public Class bStaffSalary
             objStaff = New dStaffSalary()
             RejectRecords = objStaff.RejectRecords(pFileType, pSpr, pBranchCode, pStDate, pEndDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "RejectRecords", gModuleName)
+            Throw LANVOVEXError(ex, "RejectRecords", gModuleName)
         Finally
             objStaff = Nothing
         End Try
@@ -444,7 +444,7 @@ Public Class bStaffSalary
             objStaff = New dStaffSalary
             GetUnAuthoFileNames = objStaff.GetUnAuthoFileNames(pFileType, pSpr, pBranchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthoFileNames", gModuleName)
+            Throw LANVOVEXError(ex, "GetUnAuthoFileNames", gModuleName)
         Finally
             objStaff = Nothing
         End Try
@@ -456,7 +456,7 @@ Public Class bStaffSalary
             objStaff = New dStaffSalary
             GetRSUnAuthoByFileName = objStaff.GetRSUnAuthoByFileName(pFileType, pSpr, pBranchCode, pFileName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRSUnAuthoByFileName", gModuleName)
+            Throw LANVOVEXError(ex, "GetRSUnAuthoByFileName", gModuleName)
         Finally
             objStaff = Nothing
         End Try
@@ -467,7 +467,7 @@ Public Class bStaffSalary
             objStaff = New dStaffSalary
             UpdateUnAuthoByFileName = objStaff.UpdateUnAuthoByFileName(pFileType, pSpr, pBranchCode, pFileName)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateUnAuthoByFileName", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateUnAuthoByFileName", gModuleName)
         Finally
             objStaff = Nothing
         End Try
@@ -478,7 +478,7 @@ Public Class bStaffSalary
             objStaff = New dStaffSalary
             RejectRecordsByFileName = objStaff.RejectRecordsByFileName(pFileType, pSpr, pBranchCode, pFileName)
         Catch ex As Exception
-            Throw VSTLError(ex, "RejectRecordsByFileName", gModuleName)
+            Throw LANVOVEXError(ex, "RejectRecordsByFileName", gModuleName)
         Finally
             objStaff = Nothing
         End Try
@@ -492,7 +492,7 @@ Public Class bStaffSalary
             objStaff = New dStaffSalary
             GetInvalidAccounts = objStaff.GetInvalidAccounts(dt, pCurrency)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetInvalidAccounts", gModuleName)
+            Throw LANVOVEXError(ex, "GetInvalidAccounts", gModuleName)
         Finally
             objStaff = Nothing
         End Try
@@ -507,7 +507,7 @@ Public Class bStaffSalary
             objStaff = New dStaffSalary
             SaveBulkSalaryData = objStaff.SaveBulkSalaryData(dt, BranchCode, Oprator, TrnDate, FileType, DebitAcno, FileName)
         Catch ex As Exception
-            Throw VSTLError(ex, "SaveBulkSalaryData", gModuleName)
+            Throw LANVOVEXError(ex, "SaveBulkSalaryData", gModuleName)
         Finally
             objStaff = Nothing
         End Try
@@ -518,7 +518,7 @@ Public Class bStaffSalary
             objStaff = New dStaffSalary
             GetInvalidAccountsForAutho = objStaff.GetInvalidAccountsForAutho(pFileType, pSpr, pBranchCode, pFileName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetInvalidAccountsForAutho", gModuleName)
+            Throw LANVOVEXError(ex, "GetInvalidAccountsForAutho", gModuleName)
         Finally
             objStaff = Nothing
         End Try
@@ -927,7 +927,7 @@ Public Class bStaffSalary
             End If
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidSalary", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidSalary", gModuleName)
         Finally
             bPara = Nothing
             bBranch = Nothing
@@ -961,7 +961,7 @@ Public Class bStaffSalary
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IBEntryAllowedForUser", gModuleName)
+            Throw LANVOVEXError(ex, "IBEntryAllowedForUser", gModuleName)
         Finally
             bPasingLevel = Nothing
         End Try
@@ -997,7 +997,7 @@ Public Class bStaffSalary
             End If
             bBranchHoAccounts = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckInterBrAcExists", gModuleName)
+            Throw LANVOVEXError(ex, "CheckInterBrAcExists", gModuleName)
         End Try
     End Function
 
@@ -1007,7 +1007,7 @@ Public Class bStaffSalary
             objStaff = New dStaffSalary
             GetAccountGroups = objStaff.GetAccountGroups(pFileName)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAccountGroups", gModuleName)
+            Throw LANVOVEXError(ex, "GetAccountGroups", gModuleName)
         Finally
             objStaff = Nothing
         End Try
@@ -1019,7 +1019,7 @@ Public Class bStaffSalary
             Return objStaff.UpdateReturnAmount(sFileName)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateReturnAmount", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateReturnAmount", gModuleName)
         Finally
             objStaff = Nothing
         End Try

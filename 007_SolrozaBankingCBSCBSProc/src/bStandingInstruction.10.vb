@@ -866,7 +866,7 @@ GoForNextBlock:
         Catch ex As Exception
             ' Any exception is wrapped with the method and module name and rethrown, so nothing
             ' after the failing step runs.
-            Throw VSTLError(ex, "siExecuteARS", gModuleName)
+            Throw LANVOVEXError(ex, "siExecuteARS", gModuleName)
         End Try
         '</EhFooter>
     End Function

@@ -94,8 +94,8 @@ Partial Public Class bStandingInstruction
             IsFromIB = IIf(IsDBNull(dr("IsFromIB")) = True, 0, dr("IsFromIB"))
         Catch ex As Exception
             ' Any failure above, such as an empty table, a missing column or a bad conversion, is
-            ' rethrown through VSTLError with this method and module name.
-            Throw VSTLError(ex, cFnName, gModuleName)
+            ' rethrown through LANVOVEXError with this method and module name.
+            Throw LANVOVEXError(ex, cFnName, gModuleName)
         End Try
     End Sub
 

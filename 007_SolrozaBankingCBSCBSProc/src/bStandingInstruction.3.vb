@@ -97,7 +97,7 @@ Partial Public Class bStandingInstruction
             dr("IsFromIB") = IIf(IsFromIB = 0, System.DBNull.Value, IsFromIB)
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "FillRs", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
 
     End Sub
@@ -105,7 +105,7 @@ Partial Public Class bStandingInstruction
     Public Sub SetComplete()
         Try
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "SetComplete", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "SetComplete", gModuleName)
         End Try
     End Sub
 
@@ -195,7 +195,7 @@ Partial Public Class bStandingInstruction
             objBranchMaster = Nothing
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "FillRelatedProperties", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "FillRelatedProperties", gModuleName)
         End Try
 
     End Sub
@@ -216,7 +216,7 @@ Partial Public Class bStandingInstruction
             End If
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetRecord", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
 
     End Function
@@ -285,7 +285,7 @@ Partial Public Class bStandingInstruction
             ds = Nothing
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
 
     End Function
@@ -328,7 +328,7 @@ Partial Public Class bStandingInstruction
             ds = Nothing
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw basGen.LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
 
     End Function

@@ -412,7 +412,7 @@ Partial Public Class bStandingInstruction : Inherits BusinessCommon
             FillRelatedProperties()
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         End Try
     End Function
 #End Region
@@ -617,7 +617,7 @@ Partial Public Class bStandingInstruction : Inherits BusinessCommon
             blnReject = False
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Pass", gModuleName)
+            Throw LANVOVEXError(ex, "Pass", gModuleName)
         End Try
         Return bResult
     End Function

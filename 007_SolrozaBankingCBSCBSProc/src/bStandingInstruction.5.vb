@@ -59,7 +59,7 @@ Partial Public Class bStandingInstruction
             objSIData = Nothing
             Reject = blnRejected
         Catch ex As Exception
-            Throw VSTLError(ex, "Reject", gModuleName)
+            Throw LANVOVEXError(ex, "Reject", gModuleName)
         End Try
     End Function
 
@@ -74,7 +74,7 @@ Partial Public Class bStandingInstruction
 
             GetList = rsInfo
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 
@@ -87,7 +87,7 @@ Partial Public Class bStandingInstruction
 
             GetListForCorrDeletion = rsInfo
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForCorrDeletion", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForCorrDeletion", gModuleName)
         End Try
     End Function
 
@@ -107,7 +107,7 @@ Partial Public Class bStandingInstruction
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidSI", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidSI", gModuleName)
         End Try
     End Function
 End Class

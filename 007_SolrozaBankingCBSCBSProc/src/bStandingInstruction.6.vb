@@ -929,7 +929,7 @@ EndLoop:
         Catch ex As Exception
             ' Every error is wrapped and rethrown, so the function returns True or throws and
             ' never returns False.
-            Throw VSTLError(ex, "siExecute", gModuleName)
+            Throw LANVOVEXError(ex, "siExecute", gModuleName)
         End Try
     End Function
 

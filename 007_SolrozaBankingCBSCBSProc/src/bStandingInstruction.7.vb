@@ -17,7 +17,7 @@ Partial Public Class bStandingInstruction
             mDataTable = dl.GetPriorityList(NextMaturityDate, DebitAcno, mWorkDate)
             Return mDataTable
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPriorityList", gModuleName)
+            Throw LANVOVEXError(ex, "GetPriorityList", gModuleName)
         End Try
     End Function
 
@@ -30,7 +30,7 @@ Partial Public Class bStandingInstruction
             mDataTable = dl.GetUnAuthoPriorityList(NextMaturityDate, DebitAcno, mWorkDate)
             Return mDataTable
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthoPriorityList", gModuleName)
+            Throw LANVOVEXError(ex, "GetUnAuthoPriorityList", gModuleName)
         End Try
     End Function
 
@@ -42,7 +42,7 @@ Partial Public Class bStandingInstruction
             mDataTable = dl.GetDateList(DebitAcno, mWorkDate)
             Return mDataTable
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDateList", gModuleName)
+            Throw LANVOVEXError(ex, "GetDateList", gModuleName)
         End Try
     End Function
 
@@ -54,7 +54,7 @@ Partial Public Class bStandingInstruction
             mDataTable = dl.GetAuthoList(BranchID, pSpr)
             Return mDataTable
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAuthoList", gModuleName)
+            Throw LANVOVEXError(ex, "GetAuthoList", gModuleName)
         End Try
     End Function
 
@@ -70,7 +70,7 @@ Partial Public Class bStandingInstruction
             lngCode = objData.GetNextAuto
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextCode", gModuleName)
+            Throw LANVOVEXError(ex, "GetNextCode", gModuleName)
         End Try
 
         Return lngCode
@@ -92,7 +92,7 @@ Partial Public Class bStandingInstruction
             End With
             objBank = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "IsRemitBrExists", gModuleName)
+            Throw LANVOVEXError(ex, "IsRemitBrExists", gModuleName)
         End Try
     End Function
     Private Sub FillLoanInfoCommon(ByVal bytGenerateRecPayvch As Byte, ByRef pobjAccounts As bAccounts, ByVal pAmount As Decimal, ByVal pWorkingDate As Date, Optional ByVal mLoanRepayWithBreakup As Short = 0)
@@ -109,7 +109,7 @@ Partial Public Class bStandingInstruction
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillLoanInfoCommon", gModuleName)
+            Throw LANVOVEXError(ex, "FillLoanInfoCommon", gModuleName)
         End Try
     End Sub
     Private Sub FillLoanInfo(ByRef pobjAccounts As bAccounts, ByVal pAmount As Decimal)
@@ -218,7 +218,7 @@ Partial Public Class bStandingInstruction
             End With
             objLoanDetails = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "FillLoanInfo", gModuleName)
+            Throw LANVOVEXError(ex, "FillLoanInfo", gModuleName)
         End Try
     End Sub
     Private Sub ShowExtraLoanDtl(ByRef pObjAccount As bAccounts, ByVal pAmount As Decimal, ByVal pWorkingDate As Date)
@@ -244,7 +244,7 @@ Partial Public Class bStandingInstruction
             vsPrincipal3 = decRecPrincipal
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ShowExtraLoanDtl", gModuleName)
+            Throw LANVOVEXError(ex, "ShowExtraLoanDtl", gModuleName)
         End Try
     End Sub
 
@@ -409,7 +409,7 @@ Partial Public Class bStandingInstruction
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "FillLoanRepaymentForBRISAREL", gModuleName)
+            Throw LANVOVEXError(ex, "FillLoanRepaymentForBRISAREL", gModuleName)
         Finally
         End Try
     End Function

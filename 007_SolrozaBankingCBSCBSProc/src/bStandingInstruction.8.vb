@@ -348,7 +348,7 @@ Partial Public Class bStandingInstruction
             ' Any failure while reading, numbering or logging is rethrown with this method's
             ' name added. Rows already passed to AddChanges before the failure are not undone
             ' here.
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         Finally
             ' Runs on success and on failure alike, releasing the numbering and history
             ' objects.

@@ -38,7 +38,7 @@ Partial Public Class bStandingInstruction
                 Next
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "ReverseDetails", gModuleName)
+            Throw LANVOVEXError(ex, "ReverseDetails", gModuleName)
         Finally
             dCustomers = Nothing
         End Try

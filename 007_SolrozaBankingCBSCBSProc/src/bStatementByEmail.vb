@@ -8,7 +8,7 @@ Public Class bStatementByEmail
     Inherits BusinessCommon
 
     ''' <summary>
-    ''' Every method passes this name to VSTLError, so wrapped errors show which class raised them.
+    ''' Every method passes this name to LANVOVEXError, so wrapped errors show which class raised them.
     ''' </summary>
     Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bStatementByEmail"
     Private mvarAcno As Double
@@ -236,7 +236,7 @@ Public Class bStatementByEmail
             rsTemp = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -270,7 +270,7 @@ Public Class bStatementByEmail
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
 
     End Sub
@@ -300,7 +300,7 @@ Public Class bStatementByEmail
             lBSBS = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -315,7 +315,7 @@ Public Class bStatementByEmail
             dt = lBSBS.GetList(pMOF)
             GetList = dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 
@@ -347,7 +347,7 @@ Public Class bStatementByEmail
             lBSBS = Nothing
             InsertUpdateRecord = rst
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -361,7 +361,7 @@ Public Class bStatementByEmail
             lBSBS = New dStatementByEmail
             AddToStatementByEmailHistory = lBSBS.AddToStatementByEmailHistory(pAcno, pStatementDate, pFrequency, pEmailSendDate, pOprator, pEntryNode, pEntryDate, pStatus, pRemarks, pPDFCreated, pWorkingdate)
         Catch ex As Exception
-            Throw VSTLError(ex, "AddToStatementByEmailHistory", gModuleName)
+            Throw LANVOVEXError(ex, "AddToStatementByEmailHistory", gModuleName)
         End Try
     End Function
 End Class

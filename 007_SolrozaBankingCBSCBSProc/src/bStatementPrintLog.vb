@@ -242,7 +242,7 @@ Public Class bStatementPrintLog
         Catch exp As Exception
             ' Errors are rethrown wrapped with the method and module name, so callers see where
             ' the failure happened.
-            Throw VSTLError(exp, "FillProperties", gModuleName)
+            Throw LANVOVEXError(exp, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -268,7 +268,7 @@ Public Class bStatementPrintLog
             dr("NoOfTimePrinted") = IIf(NoOfTimePrinted = 0, DBNull.Value, NoOfTimePrinted)
 
         Catch exp As Exception
-            Throw VSTLError(exp, "FillRs", gModuleName)
+            Throw LANVOVEXError(exp, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -293,7 +293,7 @@ Public Class bStatementPrintLog
             Exit Function
 
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecord", gModuleName)
+            Throw LANVOVEXError(exp, "GetRecord", gModuleName)
         End Try
 
     End Function
@@ -310,7 +310,7 @@ Public Class bStatementPrintLog
             End If
             Exit Function
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecordByAuto", gModuleName)
+            Throw LANVOVEXError(exp, "GetRecordByAuto", gModuleName)
         End Try
 
     End Function
@@ -342,7 +342,7 @@ Public Class bStatementPrintLog
             If RetVal Then FillProperties()
             InsertUpdateRecord = RetVal
         Catch exp As Exception
-            Throw VSTLError(exp, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(exp, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -363,7 +363,7 @@ Public Class bStatementPrintLog
                 GetList = New CBSData.dStatementPrintLog().GetList(pOption, pAcNo)
             End If
         Catch exp As Exception
-            Throw VSTLError(exp, "GetList", gModuleName)
+            Throw LANVOVEXError(exp, "GetList", gModuleName)
         End Try
     End Function
 
@@ -377,7 +377,7 @@ Public Class bStatementPrintLog
             pData = New CBSData.dStatementPrintLog
             AddInStatementPrintDtl = pData.AddInStatementPrintDtl(pLogAuto, pStartPage, pEndPage, pPrintType, pPrintFormat)
         Catch exp As Exception
-            Throw VSTLError(exp, "AddInStatementPrintDtl", gModuleName)
+            Throw LANVOVEXError(exp, "AddInStatementPrintDtl", gModuleName)
         Finally
             pData = Nothing
         End Try

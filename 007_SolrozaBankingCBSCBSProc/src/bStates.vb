@@ -74,7 +74,7 @@ Public Class bStates
             NameLocal = IIf(IsDBNull(dr("NameLocal")), "", dr("NameLocal"))
             ShortName = IIf(IsDBNull(dr("ShortName")), "", dr("ShortName"))
         Catch exp As Exception
-            Throw VSTLError(exp, "FillProperties", gModuleName)
+            Throw LANVOVEXError(exp, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -89,7 +89,7 @@ Public Class bStates
             dr("ShortName") = IIf(ShortName = "", DBNull.Value, ShortName)
             Exit Sub
         Catch exp As Exception
-            Throw VSTLError(exp, "FillRs", gModuleName)
+            Throw LANVOVEXError(exp, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -106,7 +106,7 @@ Public Class bStates
             Exit Function
 
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecord", gModuleName)
+            Throw LANVOVEXError(exp, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -135,7 +135,7 @@ Public Class bStates
 
             InsertUpdateRecord = RetVal
         Catch exp As Exception
-            Throw VSTLError(exp, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(exp, "InsertUpdateRecord", gModuleName)
         End Try
 
     End Function
@@ -200,7 +200,7 @@ Public Class bStates
             End With
 
         Catch exp As Exception
-            Throw VSTLError(exp, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(exp, "RecordChanges", gModuleName)
         End Try
     End Sub
 
@@ -213,7 +213,7 @@ Public Class bStates
             GetList = New CBSData.dStates().GetList(intListOpt)
             Exit Function
         Catch exp As Exception
-            Throw VSTLError(exp, "GetList", gModuleName)
+            Throw LANVOVEXError(exp, "GetList", gModuleName)
         End Try
     End Function
 

@@ -16,7 +16,7 @@ Partial Public Class bStatistics
         Dim objCulture As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentUICulture
         CultureName = objCulture.TextInfo.CultureName
         ' Only the first row is read and any further rows are ignored. This line is outside the
-        ' Try, so an empty table raises an index error that VSTLError does not wrap.
+        ' Try, so an empty table raises an index error that LANVOVEXError does not wrap.
         objrs = rsMain.Rows(0)
         Try
             ' Charges is keyed by ChargesNo and every other list by Code, so Code is left
@@ -177,7 +177,7 @@ Partial Public Class bStatistics
         Catch ex As Exception
             ' Every failure in the mapping, such as a missing column or a failed conversion, is
             ' rethrown with this method's name and the module name.
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 End Class

@@ -51,7 +51,7 @@ Partial Public Class bStatistics
                         ' to 0, ChargesNo is used instead. For example, Code 0 and ChargesNo
                         ' 17 give iFirstCode 17, while Code 42 gives 42 whatever ChargesNo
                         ' holds. CDbl throws on text that is not a number, and that error is
-                        ' rethrown through VSTLError.
+                        ' rethrown through LANVOVEXError.
                         iFirstCode = Code
                         If CDbl(iFirstCode) = 0 Then
                             iFirstCode = ChargesNo
@@ -655,7 +655,7 @@ Partial Public Class bStatistics
                     ' Update always works on the first row of rsMain, so the caller must load
                     ' exactly the row being changed before calling. Any further rows are left
                     ' untouched. An empty table throws here, and the Catch below rethrows it
-                    ' through VSTLError.
+                    ' through LANVOVEXError.
                     rstTemp = rsMain.Rows(0)
                     If StatCode = spStatictics.cInsuranceCompanyCode Or _
                         StatCode = spStatictics.cCode4 Or _
@@ -1044,7 +1044,7 @@ Partial Public Class bStatistics
                             ' parse, and it takes only "." as the decimal point. For example,
                             ' Val("12.5") is 12.5 and Val("12,5") is 12. If Limit holds text
                             ' that is not a number, CDbl throws, and the error is rethrown
-                            ' through VSTLError.
+                            ' through LANVOVEXError.
                             If Val(rstTemp("Limit").ToString) <> CDbl(Limit) Then
                                 objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Limit", Val(rstTemp("Limit").ToString), "Old Limit: " & Val(rstTemp("Limit").ToString), Limit, "New Limit: " & Limit, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
@@ -1151,7 +1151,7 @@ Partial Public Class bStatistics
                             rstTemp("ClassificationCode") = ClassificationCode
                             ' CatType is trimmed before being stored in constType. Calling
                             ' Trim on Nothing throws, and that error is rethrown through
-                            ' VSTLError.
+                            ' LANVOVEXError.
                             rstTemp("constType") = CatType.Trim
                             If AllowHis Then
                                 If Val(rstTemp("RiskScore").ToString) <> RiskScore Then
@@ -1223,7 +1223,7 @@ Partial Public Class bStatistics
             Catch ex As Exception
                 ' Every failure is rethrown wrapped with the method name and gModuleName.
                 ' History entries already added before the failure stay in objHist.
-                Throw VSTLError(ex, "FillRs", gModuleName)
+                Throw LANVOVEXError(ex, "FillRs", gModuleName)
             End Try
         End If
     End Sub

@@ -15,7 +15,7 @@ Partial Public Class bStatistics
             rs = dstatNew.GetList(Order, StatCode, criteria)
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             rs = Nothing
             dstatNew = Nothing
@@ -44,7 +44,7 @@ Partial Public Class bStatistics
             End If
             newdStat = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -74,7 +74,7 @@ Partial Public Class bStatistics
             NewdStat = Nothing
             InsertUpdateRecord = result
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -86,7 +86,7 @@ Partial Public Class bStatistics
             rsxyz = newDstat.GetCasteReligionList(pReligionCode)
             Return rsxyz
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCasteReligionList", gModuleName)
+            Throw LANVOVEXError(ex, "GetCasteReligionList", gModuleName)
         Finally
             newDstat = Nothing
         End Try
@@ -104,7 +104,7 @@ Partial Public Class bStatistics
             lerrno = dstat.GetAutoNo(StatCode, False)
             Return lerrno
         Catch ex As Exception
-            Throw VSTLError(ex, "AutoNo", gModuleName)
+            Throw LANVOVEXError(ex, "AutoNo", gModuleName)
         Finally
             dstat = Nothing
         End Try
@@ -129,12 +129,12 @@ Partial Public Class bStatistics
             End If
             newdStat = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
     ''' <summary>
-    ''' Thin wrapper. Any data-layer error is rethrown through VSTLError with this method's name.
+    ''' Thin wrapper. Any data-layer error is rethrown through LANVOVEXError with this method's name.
     ''' </summary>
     Public Function GetSubSectorList(ByVal SectorCode As Short, ByVal OrderBy As Short) As DataTable
         Dim dstat As CBSData.dStatistics
@@ -144,7 +144,7 @@ Partial Public Class bStatistics
             rsxyz = dstat.GetSubSectorList(SectorCode, OrderBy)
             Return rsxyz
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSubSectorList", gModuleName)
+            Throw LANVOVEXError(ex, "GetSubSectorList", gModuleName)
         Finally
             dstat = Nothing
         End Try
@@ -158,7 +158,7 @@ Partial Public Class bStatistics
             rsxyz = dstat.GetSubPurposeList(PurposeCode, OrderBy)
             Return rsxyz
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSubPurposeList", gModuleName)
+            Throw LANVOVEXError(ex, "GetSubPurposeList", gModuleName)
         Finally
             dstat = Nothing
         End Try
@@ -172,7 +172,7 @@ Partial Public Class bStatistics
             rsxyz = dstat.GetSubClientList(ClientID, OrderBy)
             Return rsxyz
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSubClientList", gModuleName)
+            Throw LANVOVEXError(ex, "GetSubClientList", gModuleName)
         Finally
             dstat = Nothing
         End Try
@@ -185,7 +185,7 @@ Partial Public Class bStatistics
             rsxyz = dstat.GetSectorByMrtp(MRTP, OrderBy)
             Return rsxyz
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSectorByMrtp", gModuleName)
+            Throw LANVOVEXError(ex, "GetSectorByMrtp", gModuleName)
         Finally
             dstat = Nothing
         End Try
@@ -202,7 +202,7 @@ Partial Public Class bStatistics
             rsxyz = dstat.GetInComeTax(memberType, pFormType)
             Return rsxyz
         Catch ex As Exception
-            Throw VSTLError(ex, "GetInComeTax", gModuleName)
+            Throw LANVOVEXError(ex, "GetInComeTax", gModuleName)
         Finally
             dstat = Nothing
         End Try
@@ -216,7 +216,7 @@ Partial Public Class bStatistics
             rsxyz = dstat.GetReferedByList(code)
             Return rsxyz
         Catch ex As Exception
-            Throw VSTLError(ex, "GetReferedByList", gModuleName)
+            Throw LANVOVEXError(ex, "GetReferedByList", gModuleName)
         Finally
             dstat = Nothing
         End Try

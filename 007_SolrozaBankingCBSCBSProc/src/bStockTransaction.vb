@@ -310,7 +310,7 @@ Public Class bStockTransaction
             BDMargin = IIf(IsDBNull(rsMain.Rows(0).Item("BDMargin")), 0, rsMain.Rows(0).Item("BDMargin"))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -357,7 +357,7 @@ Public Class bStockTransaction
             dr.Item("BDMargin") = BDMargin
         Catch ex As Exception
 
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -381,7 +381,7 @@ Public Class bStockTransaction
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             obj = Nothing
         End Try
@@ -413,7 +413,7 @@ Public Class bStockTransaction
             End If
             Return blnTrans
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -433,7 +433,7 @@ Public Class bStockTransaction
             Return rsTrans
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForStockTrn", g_modName)
+            Throw LANVOVEXError(ex, "GetListForStockTrn", g_modName)
         Finally
             objData = Nothing
             rsTrans = Nothing
@@ -487,7 +487,7 @@ Public Class bStockTransaction
                 Return blnTrans
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "PassReject", g_modName)
+            Throw LANVOVEXError(ex, "PassReject", g_modName)
         Finally
         End Try
 
@@ -581,7 +581,7 @@ Public Class bStockTransaction
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateLimit", g_modName)
+            Throw LANVOVEXError(ex, "UpdateLimit", g_modName)
         Finally
             objData = Nothing
             objRS = Nothing
@@ -608,7 +608,7 @@ Public Class bStockTransaction
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateSecurityLineInfo", g_modName)
+            Throw LANVOVEXError(ex, "UpdateSecurityLineInfo", g_modName)
         Finally
             objData = Nothing
             objRS = Nothing
@@ -628,7 +628,7 @@ Public Class bStockTransaction
             Return rsTrans
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForStockTrn", g_modName)
+            Throw LANVOVEXError(ex, "GetListForStockTrn", g_modName)
         Finally
             objData = Nothing
 
@@ -643,7 +643,7 @@ Public Class bStockTransaction
             rsTrans = objData.GetListForStockGenerate(mFromAcno, mToAcno)
             Return rsTrans
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForStockGenerate", g_modName)
+            Throw LANVOVEXError(ex, "GetListForStockGenerate", g_modName)
         Finally
             objData = Nothing
         End Try

@@ -434,7 +434,7 @@ Public Class bStopPayment
             SysCalcRevCharges = CDec(IIf(IsDBNull(rsMain.Rows(0)("SysCalcRevCharges")), 0, rsMain.Rows(0)("SysCalcRevCharges")))
             ReasonForReversal = CStr(IIf(IsDBNull(rsMain.Rows(0)("ReversalReason")), "", rsMain.Rows(0)("ReversalReason")))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -482,7 +482,7 @@ Public Class bStopPayment
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -507,7 +507,7 @@ Public Class bStopPayment
                 FillPatternDescr()
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             objDStopPayment = Nothing
         End Try
@@ -582,7 +582,7 @@ Public Class bStopPayment
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDisplayList", g_modName)
+            Throw LANVOVEXError(ex, "GetDisplayList", g_modName)
         Finally
             objDStopPayment = Nothing
             dt01 = Nothing
@@ -983,7 +983,7 @@ Public Class bStopPayment
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             objDStopPayment = Nothing
             objDChequeBook = Nothing
@@ -1227,7 +1227,7 @@ Public Class bStopPayment
 
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
         Finally
             objDChequeBook = Nothing
             objBChequeBook = Nothing
@@ -1251,7 +1251,7 @@ Public Class bStopPayment
 
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForReversal", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordForReversal", g_modName)
         Finally
             objDStopPayment = Nothing
         End Try
@@ -1272,7 +1272,7 @@ Public Class bStopPayment
 
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForAutho", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordForAutho", g_modName)
         Finally
             objDStopPayment = Nothing
         End Try
@@ -1360,7 +1360,7 @@ Public Class bStopPayment
             blnPass = False
             blnReject = False
         Catch ex As Exception
-            Throw VSTLError(ex, "Pass", g_modName)
+            Throw LANVOVEXError(ex, "Pass", g_modName)
         Finally
         End Try
     End Function
@@ -1393,7 +1393,7 @@ Public Class bStopPayment
             blnPass = False
             blnReject = False
         Catch ex As Exception
-            Throw VSTLError(ex, "Reject", g_modName)
+            Throw LANVOVEXError(ex, "Reject", g_modName)
         Finally
         End Try
     End Function
@@ -1421,7 +1421,7 @@ Public Class bStopPayment
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAuto", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordByAuto", g_modName)
         Finally
             objDStopPayment = Nothing
         End Try
@@ -1439,7 +1439,7 @@ Public Class bStopPayment
             ' calculation. The charge itself comes back through stopcharges.
             getCharges = objBChgsCalc.GetRunTimeChgForPatternSubPattern(dblAcNo, iChgID, pPattern, pSubPattern, sngTotCH, lgLeafs, lgLeafs, 0, False, False, pDefChg, pServiceTaxAmt, pServiceTaxInfo, pServiceTaxVchInfo, stopcharges, False, 0, 0D)
         Catch ex As Exception
-            Throw VSTLError(ex, "getCharges", g_modName)
+            Throw LANVOVEXError(ex, "getCharges", g_modName)
         Finally
             objBChgsCalc = Nothing
             sngTotCH = Nothing
@@ -1556,7 +1556,7 @@ Public Class bStopPayment
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateChargesEntry", g_modName)
+            Throw LANVOVEXError(ex, "GenerateChargesEntry", g_modName)
         Finally
             objBRecPayCharges = Nothing
             objBChgsCalc = Nothing
@@ -1579,7 +1579,7 @@ Public Class bStopPayment
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPatternName", g_modName)
+            Throw LANVOVEXError(ex, "GetPatternName", g_modName)
         Finally
             objChargesSubPattern = Nothing
         End Try
@@ -1615,7 +1615,7 @@ Public Class bStopPayment
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetStopListToValidateInTrns", g_modName)
+            Throw LANVOVEXError(ex, "GetStopListToValidateInTrns", g_modName)
         Finally
             objDStopPayment = Nothing
             rsTrnLevel = Nothing
@@ -1650,7 +1650,7 @@ Public Class bStopPayment
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsBalanceShort", g_modName)
+            Throw LANVOVEXError(ex, "IsBalanceShort", g_modName)
         Finally
             objBAccounts = Nothing
         End Try
@@ -1695,7 +1695,7 @@ Public Class bStopPayment
             Next
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ApplyServiceTaxLog", g_modName)
+            Throw LANVOVEXError(ex, "ApplyServiceTaxLog", g_modName)
         Finally
             bSTaxApplyLog = Nothing
             dSTaxApplyLog = Nothing
@@ -1709,7 +1709,7 @@ Public Class bStopPayment
             dSTaxApplyLog = New dSTaxApplyLog()
             DeleteServiceTaxInfo = dSTaxApplyLog.DeleteRecordsByRefNo_Date_TaxCode(pBranchId, pRefNo, pRefDate, CShort(pTaxCode))
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteServiceTaxInfo", g_modName)
+            Throw LANVOVEXError(ex, "DeleteServiceTaxInfo", g_modName)
         Finally
             dSTaxApplyLog = Nothing
         End Try

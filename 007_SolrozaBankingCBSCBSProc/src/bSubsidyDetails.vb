@@ -2,13 +2,13 @@ Imports Solroza.Banking.CBS.CBSData
 Imports Solroza.Banking.CBS.Enums
 ''' <summary>
 ''' Holds one subsidy record per account number as properties, mirrored to and from the first
-''' row of rsMain. Failures surface either as exceptions wrapped by VSTLError or as a False
+''' row of rsMain. Failures surface either as exceptions wrapped by LANVOVEXError or as a False
 ''' result with a message in strError.
 ''' </summary>
 Public Class bSubsidyDetails
     Inherits BusinessCommon
     ''' <summary>
-    ''' Passed to VSTLError together with the method name to identify where an error was raised.
+    ''' Passed to LANVOVEXError together with the method name to identify where an error was raised.
     ''' </summary>
     Private Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bsubsidyDetails"
 
@@ -647,7 +647,7 @@ Public Class bSubsidyDetails
         Catch ex As Exception
             ' Every failure here is rethrown wrapped, never swallowed, so callers see an
             ' exception rather than False.
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -706,7 +706,7 @@ Public Class bSubsidyDetails
             ds = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
     ''' <summary>
@@ -730,7 +730,7 @@ Public Class bSubsidyDetails
             End If
             daSubsidyDetails = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -779,7 +779,7 @@ Public Class bSubsidyDetails
             InsertUpdateRecord = result
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -793,7 +793,7 @@ Public Class bSubsidyDetails
             ' variable in Finally does not affect what the caller receives.
             GetList = ds
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         Finally
             ds = Nothing
             daSubsidyDetails = Nothing
@@ -810,7 +810,7 @@ Public Class bSubsidyDetails
 
             GetRecordForReceive = ds
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForReceive", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordForReceive", g_modName)
         End Try
     End Function
 
@@ -825,7 +825,7 @@ Public Class bSubsidyDetails
 
             GetSubsidyDetails = ds
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSubsidyDetails", g_modName)
+            Throw LANVOVEXError(ex, "GetSubsidyDetails", g_modName)
         End Try
     End Function
 
@@ -837,7 +837,7 @@ Public Class bSubsidyDetails
             ds = daSubsidyDetails.GetListInspectionAuthorised
             GetListInspectionAuthorised = ds
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListInspectionAuthorised", g_modName)
+            Throw LANVOVEXError(ex, "GetListInspectionAuthorised", g_modName)
         Finally
             ds = Nothing
             daSubsidyDetails = Nothing
@@ -851,7 +851,7 @@ Public Class bSubsidyDetails
             ds = daSubsidyDetails.GetListForFeightAuthorised
             GetListForFeightAuthorised = ds
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForFeightAuthorised", g_modName)
+            Throw LANVOVEXError(ex, "GetListForFeightAuthorised", g_modName)
         Finally
             ds = Nothing
             daSubsidyDetails = Nothing
@@ -898,7 +898,7 @@ Public Class bSubsidyDetails
                 Me.strError = "No Record Found"
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "PassRejectInspection", g_modName)
+            Throw LANVOVEXError(ex, "PassRejectInspection", g_modName)
         End Try
         Return Result
     End Function
@@ -972,7 +972,7 @@ Public Class bSubsidyDetails
                 Me.strError = "No Record Found"
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "PassRejectForFeight", g_modName)
+            Throw LANVOVEXError(ex, "PassRejectForFeight", g_modName)
         Finally
             PBR = Nothing
         End Try
@@ -1039,7 +1039,7 @@ Public Class bSubsidyDetails
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ValidateAcno", g_modName)
+            Throw LANVOVEXError(ex, "ValidateAcno", g_modName)
         End Try
     End Function
 

@@ -183,7 +183,7 @@ Public Class bSubsidyRecDetails
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, strProcName, g_modName)
+            Throw LANVOVEXError(ex, strProcName, g_modName)
         End Try
 
     End Sub
@@ -221,7 +221,7 @@ Public Class bSubsidyRecDetails
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, strProcName, g_modName)
+            Throw LANVOVEXError(ex, strProcName, g_modName)
         End Try
 
     End Sub
@@ -251,13 +251,13 @@ Public Class bSubsidyRecDetails
 
             objData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, strProcName, g_modName)
+            Throw LANVOVEXError(ex, strProcName, g_modName)
         End Try
 
     End Function
 
     ''' <summary>
-    ''' Returns the data layer's result. Any error is rethrown through VSTLError with the procedure
+    ''' Returns the data layer's result. Any error is rethrown through LANVOVEXError with the procedure
     ''' and module names.
     ''' </summary>
     Public Function InsertUpdateRecord(ByRef UpdateMode As Enums.EnumClass.DataUpdateEnum) As Boolean
@@ -297,7 +297,7 @@ Public Class bSubsidyRecDetails
 
             objData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, strProcName, g_modName)
+            Throw LANVOVEXError(ex, strProcName, g_modName)
         End Try
 
     End Function
@@ -318,7 +318,7 @@ Public Class bSubsidyRecDetails
             GetList = objDataSet
 
         Catch ex As Exception
-            Throw VSTLError(ex, strProcName, g_modName)
+            Throw LANVOVEXError(ex, strProcName, g_modName)
         Finally
             ' Clears only the local reference. The table already assigned to GetList is still
             ' returned to the caller.

@@ -2,7 +2,7 @@ Imports Solroza.Banking.CBS.CBSData
 Imports Solroza.Banking.CBS.Enums.EnumClass
 ''' <summary>
 ''' Holds one subsidy scheme. The properties mirror the first row of rsMain, and every method passes
-''' errors through VSTLError with its own name and this module name.
+''' errors through LANVOVEXError with its own name and this module name.
 ''' </summary>
 Public Class bSubsidyScheme
     Inherits BusinessCommon
@@ -157,7 +157,7 @@ Public Class bSubsidyScheme
             Return dt
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             dt = Nothing
             objSubsidyScheme = Nothing
@@ -183,7 +183,7 @@ Public Class bSubsidyScheme
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             objSubsidyScheme = Nothing
         End Try
@@ -204,7 +204,7 @@ Public Class bSubsidyScheme
 
             ' GetRecord(0) replaces rsMain with the table returned for code 0 and supplies the
             ' columns for NewRow. If it returns Nothing, NewRow fails and the error goes through
-            ' VSTLError. FillRs writes Rows(0), so the new row is the one saved only when that
+            ' LANVOVEXError. FillRs writes Rows(0), so the new row is the one saved only when that
             ' table starts empty.
             If UpdateMode = DataUpdateEnum.Insert Then
                 GetRecord(0)
@@ -218,7 +218,7 @@ Public Class bSubsidyScheme
             ' the row are picked up.
             FillProperties()
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             objSubsidyScheme = Nothing
         End Try
@@ -248,7 +248,7 @@ Public Class bSubsidyScheme
             Me.RatePattern = IIf(IsDBNull(dr("RatePattern")), 0, dr("RatePattern"))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         Finally
         End Try
     End Sub
@@ -273,7 +273,7 @@ Public Class bSubsidyScheme
                 .Item("RatePattern") = IIf(RatePattern = 0, 0, RatePattern)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         Finally
         End Try
     End Sub
@@ -282,7 +282,7 @@ Public Class bSubsidyScheme
         Try
             AutoNo = objSubsidyScheme.GetAutoNo
         Catch ex As Exception
-            Throw VSTLError(ex, "AutoNo", gModuleName)
+            Throw LANVOVEXError(ex, "AutoNo", gModuleName)
         Finally
             objSubsidyScheme = Nothing
         End Try
@@ -296,7 +296,7 @@ Public Class bSubsidyScheme
             Return dt
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetACType", gModuleName)
+            Throw LANVOVEXError(ex, "GetACType", gModuleName)
         Finally
             dt = Nothing
             objSubsidyScheme = Nothing
@@ -311,7 +311,7 @@ Public Class bSubsidyScheme
             Return dt
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTDRate", gModuleName)
+            Throw LANVOVEXError(ex, "GetTDRate", gModuleName)
         Finally
             dt = Nothing
             objSubsidyScheme = Nothing
@@ -322,7 +322,7 @@ Public Class bSubsidyScheme
         Try
             GetOnlyAccName = objSubsidyScheme.GetOnlyAccName(pAccountNumber)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOnlyName", gModuleName)
+            Throw LANVOVEXError(ex, "GetOnlyName", gModuleName)
         Finally
             objSubsidyScheme = Nothing
         End Try

@@ -40,7 +40,7 @@ Public Class bSupple
             rsMain = objSupple.GetAccountTypeTotal
             Return rsMain
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAccountTypeTotal", g_modName)
+            Throw LANVOVEXError(ex, "GetAccountTypeTotal", g_modName)
         Finally
             ' The caller still receives the table, because Return has already taken the reference.
             rsMain = Nothing
@@ -56,7 +56,7 @@ Public Class bSupple
             rsMain = objSupple.GetGLCashOpBalance
             Return rsMain.Rows(0).Item(1)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetGLCashAccount", g_modName)
+            Throw LANVOVEXError(ex, "GetGLCashAccount", g_modName)
         Finally
             objSupple = Nothing
             rsMain = Nothing
@@ -70,7 +70,7 @@ Public Class bSupple
             Return IIf(IsDBNull(rsMain.Rows(0).Item(0)), 0, rsMain.Rows(0).Item(0))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAllCashierBalance", g_modName)
+            Throw LANVOVEXError(ex, "GetAllCashierBalance", g_modName)
         Finally
             objSupple = Nothing
             rsMain = Nothing
@@ -81,7 +81,7 @@ Public Class bSupple
             objSupple = New dSupple
             Return objSupple.DeleteSuppleVouchers()
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteSuppleVouchers", g_modName)
+            Throw LANVOVEXError(ex, "DeleteSuppleVouchers", g_modName)
         Finally
             objSupple = Nothing
         End Try
@@ -91,7 +91,7 @@ Public Class bSupple
             objSupple = New dSupple
             Return objSupple.CheckTBtally
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckTBtally", g_modName)
+            Throw LANVOVEXError(ex, "CheckTBtally", g_modName)
         Finally
             objSupple = Nothing
         End Try
@@ -178,7 +178,7 @@ Public Class bSupple
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "SuppleVouchers", g_modName)
+            Throw LANVOVEXError(ex, "SuppleVouchers", g_modName)
         Finally
             rsMain = Nothing
             objDaily = Nothing
@@ -231,7 +231,7 @@ Public Class bSupple
             End With
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "DailyTransaction", g_modName)
+            Throw LANVOVEXError(ex, "DailyTransaction", g_modName)
         Finally
         End Try
     End Function
@@ -242,7 +242,7 @@ Public Class bSupple
             Return objSupple.CheckCurrencyWiseTBTally()
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCurrencyWiseTBTallyTotals", g_modName)
+            Throw LANVOVEXError(ex, "GetCurrencyWiseTBTallyTotals", g_modName)
         Finally
         End Try
     End Function
@@ -253,7 +253,7 @@ Public Class bSupple
             Return objSupple.CheckTellerGLAcClosingBalance()
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckTellerGLAcClosingBalance", g_modName)
+            Throw LANVOVEXError(ex, "CheckTellerGLAcClosingBalance", g_modName)
         Finally
             objSupple = Nothing
         End Try
@@ -264,7 +264,7 @@ Public Class bSupple
             Return objSupple.CheckCashInTransitAcClBalToZero(pBranchCode)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckCashInTransitAcClBalToZero", g_modName)
+            Throw LANVOVEXError(ex, "CheckCashInTransitAcClBalToZero", g_modName)
         Finally
             objSupple = Nothing
         End Try

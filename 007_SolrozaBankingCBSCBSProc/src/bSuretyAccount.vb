@@ -70,7 +70,7 @@ Public Class bSuretyAccount
             SuretyCode = IIf(IsDBNull(rsMain.Rows(0)("SuretyCode")), 0, rsMain.Rows(0)("SuretyCode"))
             Status = IIf(IsDBNull(rsMain.Rows(0)("Status")), 0, rsMain.Rows(0)("Status"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -86,7 +86,7 @@ Public Class bSuretyAccount
             dr("SuretyCode") = IIf(SuretyCode = 0, DBNull.Value, SuretyCode)
             dr("Status") = Status
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -106,7 +106,7 @@ Public Class bSuretyAccount
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             obj = Nothing
         End Try
@@ -132,7 +132,7 @@ Public Class bSuretyAccount
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             obj = Nothing
         End Try
@@ -144,7 +144,7 @@ Public Class bSuretyAccount
             obj = New dSuretyAccount
             Return obj.RemoveContents(AcnoID)
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveContents", g_modName)
+            Throw LANVOVEXError(ex, "RemoveContents", g_modName)
         Finally
             obj = Nothing
         End Try
@@ -158,7 +158,7 @@ Public Class bSuretyAccount
             rs = obj.GetList(pAcNo)
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         Finally
             obj = Nothing
             rs = Nothing
@@ -171,7 +171,7 @@ Public Class bSuretyAccount
             obj = New dSuretyAccount
             DeleteRecord = obj.DeleteRecord(pBranchCode, lgAuto)
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteRecord", g_modName)
+            Throw LANVOVEXError(ex, "DeleteRecord", g_modName)
         Finally
             obj = Nothing
         End Try
@@ -220,7 +220,7 @@ Public Class bSuretyAccount
             Exit Function               '// If no error then Exit Function
 
         Catch ex As Exception           '// Any error Occured, throw the error to UI
-            Throw VSTLError(ex, "ReverseSuretyDetails", g_modName)
+            Throw LANVOVEXError(ex, "ReverseSuretyDetails", g_modName)
         Finally
             Obj = Nothing
         End Try

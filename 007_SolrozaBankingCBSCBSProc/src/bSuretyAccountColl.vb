@@ -38,7 +38,7 @@ Public Class bSuretyAccountColl
             If Index > mcolSuretyAccount.Count Then Item = New bSuretyAccount : Exit Function
             Item = mcolSuretyAccount.Item(Index)
         Catch ex As Exception
-            Throw VSTLError(ex, "Item", g_modName)
+            Throw LANVOVEXError(ex, "Item", g_modName)
         End Try
     End Function
 
@@ -47,7 +47,7 @@ Public Class bSuretyAccountColl
             mcolSuretyAccount.Remove(Index)
             Delete = True
         Catch ex As Exception
-            Throw VSTLError(ex, "Delete", g_modName)
+            Throw LANVOVEXError(ex, "Delete", g_modName)
         End Try
     End Function
 
@@ -76,7 +76,7 @@ Public Class bSuretyAccountColl
             mcolSuretyAccount.Add(objResources, lngNewIndex)
             Add = True
         Catch ex As Exception
-            Throw VSTLError(ex, conRoutine, g_modName)
+            Throw LANVOVEXError(ex, conRoutine, g_modName)
         Finally
             objResources = Nothing
         End Try
@@ -98,7 +98,7 @@ Public Class bSuretyAccountColl
             objSuretyMaster = New bSuretyAccount
             FillCollection(GetStrings(objSuretyMaster.GetList(pAcNo), "^", "|"))
         Catch ex As Exception
-            Throw VSTLError(ex, conRoutine, g_modName)
+            Throw LANVOVEXError(ex, conRoutine, g_modName)
         Finally
             objSuretyMaster = Nothing
         End Try
@@ -127,7 +127,7 @@ Public Class bSuretyAccountColl
                 Val(strSplit(3)), Val(strSplit(4)))
             Next lngCnt
         Catch ex As Exception
-            Throw VSTLError(ex, conRoutine, g_modName)
+            Throw LANVOVEXError(ex, conRoutine, g_modName)
         Finally
 
         End Try
@@ -144,7 +144,7 @@ Public Class bSuretyAccountColl
                 Next lngCnt
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, conRoutine, g_modName)
+            Throw LANVOVEXError(ex, conRoutine, g_modName)
         Finally
 
         End Try
@@ -189,7 +189,7 @@ Public Class bSuretyAccountColl
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, conRoutine, g_modName)
+            Throw LANVOVEXError(ex, conRoutine, g_modName)
         Finally
             objSuretyCtl = Nothing
         End Try
@@ -284,7 +284,7 @@ Public Class bSuretyAccountColl
             End With
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, conRoutine, g_modName)
+            Throw LANVOVEXError(ex, conRoutine, g_modName)
         Finally
             objSuretyAcCtr = Nothing
             objOldColl = Nothing
@@ -317,7 +317,7 @@ Nxt_Row:
                 Next lngCnt2
             Next lngCnt
         Catch ex As Exception
-            Throw VSTLError(ex, conRoutine, g_modName)
+            Throw LANVOVEXError(ex, conRoutine, g_modName)
         End Try
     End Function
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -288,7 +288,7 @@ Public Class bSuretyMaster
             Flag = IIf(IsDBNull(rsMain.Rows(0).Item("Flag")), 0, rsMain.Rows(0).Item("Flag"))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
 
         End Try
     End Sub
@@ -347,7 +347,7 @@ Public Class bSuretyMaster
             dr("ModifiedOn") = IIf(IsNothing(ModifiedOn), System.DBNull.Value, ModifiedOn)
             dr("Flag") = IIf(Flag = 0, System.DBNull.Value, Flag)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
 
 
         End Try
@@ -373,7 +373,7 @@ Public Class bSuretyMaster
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
 
 
         Finally
@@ -421,7 +421,7 @@ Public Class bSuretyMaster
             ' DBNull show again as 0 or "".
             If InsertUpdateRecord Then FillProperties()
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
 
         Finally
             mdata = Nothing
@@ -478,7 +478,7 @@ Public Class bSuretyMaster
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
 
         End Try
     End Function
@@ -491,7 +491,7 @@ Public Class bSuretyMaster
             tmpDt = mData.GetList(iBranchId)
             GetList = tmpDt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
 
         Finally
             mData = Nothing
@@ -514,7 +514,7 @@ Public Class bSuretyMaster
                 GetRecordByCustomer = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByCustomer", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordByCustomer", g_modName)
 
 
         Finally
@@ -541,7 +541,7 @@ Public Class bSuretyMaster
                 mvarCustomerName = Trim(mData.Name)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidCustomer", g_modName)
+            Throw LANVOVEXError(ex, "IsValidCustomer", g_modName)
 
         Finally
             mData = Nothing
@@ -593,7 +593,7 @@ Public Class bSuretyMaster
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidSurety", g_modName)
+            Throw LANVOVEXError(ex, "IsValidSurety", g_modName)
 
         End Try
     End Function
@@ -643,7 +643,7 @@ Public Class bSuretyMaster
         Catch ex As Exception
             blnPass = False
             blnReject = False
-            Throw VSTLError(ex, "Pass", g_modName)
+            Throw LANVOVEXError(ex, "Pass", g_modName)
 
         End Try
     End Function
@@ -689,7 +689,7 @@ Public Class bSuretyMaster
             blnPass = False
             blnReject = False
         Catch ex As Exception
-            Throw VSTLError(ex, "Reject", g_modName)
+            Throw LANVOVEXError(ex, "Reject", g_modName)
 
         Finally
             mData = Nothing
@@ -701,7 +701,7 @@ Public Class bSuretyMaster
             Dim suretyMember As New Solroza.Banking.CBS.CBSData.dSuretyMaster
             getStaffCustomer = suretyMember.GetStaffCustomer(suretyAuto)
         Catch ex As Exception
-            Throw VSTLError(ex, "getStaffCustomer", g_modName)
+            Throw LANVOVEXError(ex, "getStaffCustomer", g_modName)
         End Try
     End Function
 End Class

@@ -147,7 +147,7 @@ Public Class bSuspiciousCustomer
                 markind = IIf(IsDBNull(.Rows(0)("markind")), 0, .Rows(0)("markind"))
             End With
         Catch exp As Exception
-            Throw VSTLError(exp, "FillProperties", gModuleName)
+            Throw LANVOVEXError(exp, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -174,7 +174,7 @@ Public Class bSuspiciousCustomer
                 .Rows(lRow)("markind") = markind
             End With
         Catch exp As Exception
-            Throw VSTLError(exp, "FillRs", gModuleName)
+            Throw LANVOVEXError(exp, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -198,7 +198,7 @@ Public Class bSuspiciousCustomer
                 GetRecord = True
             End If
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecord", gModuleName)
+            Throw LANVOVEXError(exp, "GetRecord", gModuleName)
         Finally
             mvarBusObj = Nothing
         End Try
@@ -235,7 +235,7 @@ Public Class bSuspiciousCustomer
 
             Return blnReturn
         Catch exp As Exception
-            Throw VSTLError(exp, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(exp, "InsertUpdateRecord", gModuleName)
         Finally
             mvarBusObj = Nothing
         End Try
@@ -252,7 +252,7 @@ Public Class bSuspiciousCustomer
             mvarBusObj = New dSuspiciousCustomer
             Return mvarBusObj.GetListForSuspEntryAuthorisation(lngBranchId, intMark, pSpr)
         Catch exp As Exception
-            Throw VSTLError(exp, "GetListForInsolventEntryAuthorisation", gModuleName)
+            Throw LANVOVEXError(exp, "GetListForInsolventEntryAuthorisation", gModuleName)
         Finally
             mvarBusObj = Nothing
         End Try
@@ -329,7 +329,7 @@ Public Class bSuspiciousCustomer
                 End If
             End If
         Catch exp As Exception
-            Throw VSTLError(exp, "PassRejectForEntry", gModuleName)
+            Throw LANVOVEXError(exp, "PassRejectForEntry", gModuleName)
         End Try
     End Function
 
@@ -338,7 +338,7 @@ Public Class bSuspiciousCustomer
         Try
             Return mSusCust.IsSuspiciousCustomer(pCustNo)
         Catch exp As Exception
-            Throw VSTLError(exp, "IsSuspiciousCustomer", gModuleName)
+            Throw LANVOVEXError(exp, "IsSuspiciousCustomer", gModuleName)
         Finally
         End Try
     End Function
@@ -370,7 +370,7 @@ Public Class bSuspiciousCustomer
             End With
 
         Catch exp As Exception
-            Throw VSTLError(exp, "InsertAMLTransaction", gModuleName)
+            Throw LANVOVEXError(exp, "InsertAMLTransaction", gModuleName)
         Finally
             mEvent = Nothing
         End Try

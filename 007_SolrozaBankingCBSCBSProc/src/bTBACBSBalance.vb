@@ -338,7 +338,7 @@ Public Class bTBACBSBalance
                 GetRecord = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -366,7 +366,7 @@ Public Class bTBACBSBalance
             FillProperties()
             mP = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -376,7 +376,7 @@ Public Class bTBACBSBalance
             mP.DeleteExistingData(pBranchcode, pTrndate)
             mP = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteExistingData", gModuleName)
+            Throw LANVOVEXError(ex, "DeleteExistingData", gModuleName)
         End Try
     End Sub
 
@@ -385,7 +385,7 @@ Public Class bTBACBSBalance
             Dim mP As New dTBACBSBalance
             GetOtherAccounts = mP.GetOtherAccounts(pBranchcode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetOtherAccounts", gModuleName)
+            Throw LANVOVEXError(ex, "GetOtherAccounts", gModuleName)
         End Try
     End Function
 
@@ -441,7 +441,7 @@ Public Class bTBACBSBalance
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCBSAcNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetCBSAcNo", gModuleName)
         End Try
     End Function
 
@@ -507,7 +507,7 @@ Public Class bTBACBSBalance
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "FillOtherProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillOtherProperties", gModuleName)
         End Try
     End Sub
 
@@ -546,7 +546,7 @@ Public Class bTBACBSBalance
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCBSAcNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetCBSAcNo", gModuleName)
         End Try
     End Function
 #End Region

@@ -6,7 +6,7 @@ Imports Solroza.Banking.CBS.CBSData
 Partial Public Class bTCBeneficiaryMaster
     Inherits BusinessCommon
     ''' <summary>
-    ''' Identifies this class as the source module in every error rethrown through VSTLError.
+    ''' Identifies this class as the source module in every error rethrown through LANVOVEXError.
     ''' </summary>
     Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bTCBeneficiaryMaster"
 
@@ -349,7 +349,7 @@ Partial Public Class bTCBeneficiaryMaster
     Private Sub FillRS()
         Try
 
-            ' Throws, wrapped by VSTLError, if rsMain holds no rows. An update therefore needs an
+            ' Throws, wrapped by LANVOVEXError, if rsMain holds no rows. An update therefore needs an
             ' earlier GetRecord that found a record.
             With rsMain.Rows(0)
                 ' BranchCode, Code, Status and Opr are written as they are, so 0 is stored as 0
@@ -392,7 +392,7 @@ Partial Public Class bTCBeneficiaryMaster
                 .Item("Opr") = mvarOpr
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRS", gModuleName)
+            Throw LANVOVEXError(ex, "FillRS", gModuleName)
         End Try
     End Sub
 
@@ -437,7 +437,7 @@ Partial Public Class bTCBeneficiaryMaster
                 mvarOpr = IIf(IsDBNull(.Item("Opr")), 0, .Item("Opr"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -459,7 +459,7 @@ Partial Public Class bTCBeneficiaryMaster
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -500,7 +500,7 @@ Partial Public Class bTCBeneficiaryMaster
             mvarCode = rsMain.Rows(0).Item("Code")
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             objData = Nothing
         End Try

@@ -150,7 +150,7 @@ Public Class bTCBeneficiarySignatures
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRS", gModuleName)
+            Throw LANVOVEXError(ex, "FillRS", gModuleName)
         End Try
     End Sub
 
@@ -174,7 +174,7 @@ Public Class bTCBeneficiarySignatures
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -197,7 +197,7 @@ Public Class bTCBeneficiarySignatures
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAutoNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByAutoNo", gModuleName)
         Finally
             l_dTCDepSign = Nothing
         End Try
@@ -219,7 +219,7 @@ Public Class bTCBeneficiarySignatures
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByBenefNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByBenefNo", gModuleName)
         Finally
             l_dTCDepSign = Nothing
         End Try
@@ -257,7 +257,7 @@ Public Class bTCBeneficiarySignatures
             mvarAutoNo = rsMain.Rows(0).Item("AutoNo")
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             l_dTCDepSign = Nothing
         End Try

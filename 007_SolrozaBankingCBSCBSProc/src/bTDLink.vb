@@ -248,7 +248,7 @@ Public Class bTDLink
             TdLinkDate = IIf(IsNothing(rsMain.Rows(0).Item("TdLinkDate")), Nothing, rsMain.Rows(0).Item("TdLinkDate"))
             TdDeactivateDate = IIf(IsNothing(rsMain.Rows(0).Item("TdDeactivateDate")), Nothing, rsMain.Rows(0).Item("TdDeactivateDate"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName) 'Programming error or internal error. May be due to low system resources 
+            Throw LANVOVEXError(ex, "FillProperties", g_modName) 'Programming error or internal error. May be due to low system resources 
         End Try
     End Sub
 
@@ -290,7 +290,7 @@ Public Class bTDLink
                 dr.Item("TdDeactivateDate") = DBNull.Value
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -311,7 +311,7 @@ Public Class bTDLink
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName) 'Programming error or internal error. May be due to low system resources 
+            Throw LANVOVEXError(ex, "GetRecord", g_modName) 'Programming error or internal error. May be due to low system resources 
         Finally
             lData = Nothing
         End Try
@@ -354,7 +354,7 @@ Public Class bTDLink
                 'History Noting has to be done in calling root
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName) 'Programming error or internal error. May be due to low system resources 
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName) 'Programming error or internal error. May be due to low system resources 
         Finally
             lData = Nothing
         End Try
@@ -419,7 +419,7 @@ Public Class bTDLink
             lTran = 0
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", g_modName)
+            Throw LANVOVEXError(ex, "RecordChanges", g_modName)
         Finally
             lRunningNumbers = Nothing
             lChangeHistory = Nothing
@@ -465,7 +465,7 @@ Public Class bTDLink
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ReverseTDLinkDetails", g_modName) 'Programming error or internal error. May be due to low system resources 
+            Throw LANVOVEXError(ex, "ReverseTDLinkDetails", g_modName) 'Programming error or internal error. May be due to low system resources 
 
         Finally
             lData = Nothing

@@ -190,7 +190,7 @@ Public Class bTDODCControl
             ' ignored.
             With rsMain
                 ' CurrencyCode is the only column read without a null check. A null value fails
-                ' this assignment and is rethrown through VSTLError.
+                ' this assignment and is rethrown through LANVOVEXError.
                 CurrencyCode = .Rows(0)("CurrencyCode")
                 ACType = IIf(IsDBNull(.Rows(0)("ACType")), 0, .Rows(0)("ACType"))
                 Margin = IIf(IsDBNull(.Rows(0)("Margin")), 0, .Rows(0)("Margin"))
@@ -213,7 +213,7 @@ Public Class bTDODCControl
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
 
     End Sub
@@ -262,7 +262,7 @@ Public Class bTDODCControl
                 .Rows(0)("PrematureIntRate") = PrematureIntRate
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
 
     End Sub
@@ -275,7 +275,7 @@ Public Class bTDODCControl
             rsTemp = objData.GetCurrency()
             Return rsTemp
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetACType", gModuleName)
+            Throw LANVOVEXError(Ex, "GetACType", gModuleName)
         Finally
             ' The table has already been handed to Return, so clearing the local here does not
             ' change what the caller receives.
@@ -294,7 +294,7 @@ Public Class bTDODCControl
             rsTemp = objData.GetACType(Code)
             Return rsTemp
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetACType", gModuleName)
+            Throw LANVOVEXError(Ex, "GetACType", gModuleName)
         Finally
             rsTemp = Nothing
             objData = Nothing
@@ -310,7 +310,7 @@ Public Class bTDODCControl
             rsTemp = objData.GetRecord(ACtype, Currencycode, Nothing)
             Return rsTemp
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetACType", gModuleName)
+            Throw LANVOVEXError(Ex, "GetACType", gModuleName)
         Finally
             rsTemp = Nothing
             objData = Nothing
@@ -331,7 +331,7 @@ Public Class bTDODCControl
             Return iReturn
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBaseType", gModuleName)
+            Throw LANVOVEXError(ex, "GetBaseType", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -363,7 +363,7 @@ Public Class bTDODCControl
             objData = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
 
     End Function
@@ -421,7 +421,7 @@ Public Class bTDODCControl
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     '~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~
@@ -607,7 +607,7 @@ Public Class bTDODCControl
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         Finally
             objCommon = Nothing
             ' objHist is released after each call, so the check above creates a fresh
@@ -628,7 +628,7 @@ Public Class bTDODCControl
             rsTemp = objData.GetList()
             Return rsTemp
         Catch Ex As Exception
-            Throw VSTLError(Ex, "GetList", gModuleName)
+            Throw LANVOVEXError(Ex, "GetList", gModuleName)
         Finally
             rsTemp = Nothing
             objData = Nothing

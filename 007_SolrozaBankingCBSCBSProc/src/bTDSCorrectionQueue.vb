@@ -9,7 +9,7 @@ Public Class bTDSCorrectionQueue
     Inherits BusinessCommon
 
     ''' <summary>
-    ''' Passed to VSTLError with the method name, so rethrown errors identify this class.
+    ''' Passed to LANVOVEXError with the method name, so rethrown errors identify this class.
     ''' </summary>
     Private Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bTDSCorrectionQueue"
 
@@ -452,7 +452,7 @@ Public Class bTDSCorrectionQueue
             ' The failure is rethrown wrapped, with this method's name, and no property
             ' assignments are undone. Properties set before the failing column keep their new
             ' values.
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -510,7 +510,7 @@ Public Class bTDSCorrectionQueue
             dr("OldReversalInd") = IIf(OldReversalInd = 0, DBNull.Value, OldReversalInd)
             dr("TDSOrgAutoNo") = IIf(TDSOrgAutoNo = 0, DBNull.Value, TDSOrgAutoNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -530,7 +530,7 @@ Public Class bTDSCorrectionQueue
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             mData = Nothing
         End Try
@@ -552,7 +552,7 @@ Public Class bTDSCorrectionQueue
                 GetRecordByTDSAuto = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByTDSAuto", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordByTDSAuto", g_modName)
         Finally
             mData = Nothing
         End Try
@@ -581,7 +581,7 @@ Public Class bTDSCorrectionQueue
                 rsMain.Rows.Add(dr)
             End If
             ' If the last load found no rows and the mode is not mdAddNew, rsMain is empty and
-            ' FillRs fails on Rows(0). The error is rethrown through VSTLError.
+            ' FillRs fails on Rows(0). The error is rethrown through LANVOVEXError.
             FillRs()
             ' The whole table goes to the data layer. After the GetRecord(0) call above, this is
             ' that table plus the added row.
@@ -589,7 +589,7 @@ Public Class bTDSCorrectionQueue
 
             Return mRecordSaved
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             mData = Nothing
         End Try

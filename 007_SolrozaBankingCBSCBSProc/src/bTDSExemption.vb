@@ -187,7 +187,7 @@ Public Class bTDSExemption
 
             IsAuthorised = IIf(IsDBNull(rsMain.Rows(0)("IsAuthorised")), 0, rsMain.Rows(0)("IsAuthorised"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
     ''' <summary>
@@ -227,7 +227,7 @@ Public Class bTDSExemption
             dr("IsAuthorised") = IIf(IsAuthorised = 0, DBNull.Value, CObj(IsAuthorised))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
 
     End Sub
@@ -236,7 +236,7 @@ Public Class bTDSExemption
         Try
 
         Catch ex As Exception
-            Throw VSTLError(ex, "SaveAll", g_modName)
+            Throw LANVOVEXError(ex, "SaveAll", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -256,7 +256,7 @@ Public Class bTDSExemption
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             objdata = Nothing
         End Try
@@ -273,7 +273,7 @@ Public Class bTDSExemption
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAuto", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordByAuto", g_modName)
         Finally
             objdata = Nothing
         End Try
@@ -310,7 +310,7 @@ Public Class bTDSExemption
 
             Return Nrml
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             objdata = Nothing
         End Try
@@ -353,7 +353,7 @@ Public Class bTDSExemption
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PassReject", g_modName)
+            Throw LANVOVEXError(ex, "PassReject", g_modName)
         Finally
             objDTDSExemption = Nothing
         End Try
@@ -364,7 +364,7 @@ Public Class bTDSExemption
             objdata = New dTDSExemption
             GetUnAuthorisedList = objdata.GetUnAuthorisedList(pBranchId, pSpr)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedList", g_modName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedList", g_modName)
         Finally
             objdata = Nothing
         End Try
@@ -376,7 +376,7 @@ Public Class bTDSExemption
             GetList = objData.GetList(0)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -396,7 +396,7 @@ Public Class bTDSExemption
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidForSave", g_modName)
+            Throw LANVOVEXError(ex, "IsValidForSave", g_modName)
         Finally
 
         End Try
@@ -442,7 +442,7 @@ Public Class bTDSExemption
                 IsValidForExemption = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidForExemption", g_modName)
+            Throw LANVOVEXError(ex, "IsValidForExemption", g_modName)
         Finally
             rsTDSExemption = Nothing
             objBCustomer = Nothing

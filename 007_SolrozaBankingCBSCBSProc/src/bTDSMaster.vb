@@ -9,7 +9,7 @@ Imports Solroza.Banking.CBS.Enums.EnumClass
 ''' to the government.
 ''' </summary>
 Public Class bTDSMaster
-    Inherits CBSProc.BusinessCommon
+    Inherits Solroza.Banking.CBS.CBSProc.BusinessCommon
     Private Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bTDSMaster"
 
     Private mvarAuto As Integer
@@ -541,7 +541,7 @@ Public Class bTDSMaster
             CurrencyAmount = IIf(IsDBNull(rsMain.Rows(0).Item("CurrencyAmount")), 0, rsMain.Rows(0).Item("CurrencyAmount"))
             CurrencyRate = IIf(IsDBNull(rsMain.Rows(0).Item("CurrencyRate")), 0, rsMain.Rows(0).Item("CurrencyRate"))
         Catch ex As Exception
-            Throw VSTLError(ex, pModule, g_modName)
+            Throw LANVOVEXError(ex, pModule, g_modName)
         End Try
     End Sub
 
@@ -596,7 +596,7 @@ Public Class bTDSMaster
             dr.Item("CurrencyAmount") = CurrencyAmount
             dr.Item("CurrencyRate") = CurrencyRate
         Catch ex As Exception
-            Throw VSTLError(ex, pModule, g_modName)
+            Throw LANVOVEXError(ex, pModule, g_modName)
         End Try
     End Sub
     Public Sub New()
@@ -625,7 +625,7 @@ Public Class bTDSMaster
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, pModule, g_modName)
+            Throw LANVOVEXError(ex, pModule, g_modName)
         Finally
             objData = Nothing
         End Try
@@ -670,7 +670,7 @@ Public Class bTDSMaster
             GetTransAmtConverToBRCurrency = pAmtInBrCurrency
 
         Catch ex As Exception
-            Throw VSTLError(ex, pModule, g_modName)
+            Throw LANVOVEXError(ex, pModule, g_modName)
         Finally
             objCurrency = Nothing
         End Try
@@ -718,7 +718,7 @@ Public Class bTDSMaster
                 GetListForOperations = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, pModule, g_modName)
+            Throw LANVOVEXError(ex, pModule, g_modName)
         Finally
             dtRow = Nothing
             rsTemp = Nothing
@@ -753,7 +753,7 @@ Public Class bTDSMaster
                 GetAllReadyPaidList = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, pModule, g_modName)
+            Throw LANVOVEXError(ex, pModule, g_modName)
         Finally
             dtRow = Nothing
             rsTemp = Nothing
@@ -819,7 +819,7 @@ Public Class bTDSMaster
 
             Return blnValid
         Catch ex As Exception
-            Throw VSTLError(ex, pModule, g_modName)
+            Throw LANVOVEXError(ex, pModule, g_modName)
         End Try
     End Function
 
@@ -975,7 +975,7 @@ Public Class bTDSMaster
 
             IsValidForOperations = blnValid
         Catch ex As Exception
-            Throw VSTLError(ex, pModule, g_modName)
+            Throw LANVOVEXError(ex, pModule, g_modName)
         End Try
     End Function
 
@@ -993,7 +993,7 @@ Public Class bTDSMaster
                 mvarLastValidProvDate = objData.GetLastTrnProvDate(dblAcNo, 2)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, pModule, g_modName)
+            Throw LANVOVEXError(ex, pModule, g_modName)
         Finally
             objData = Nothing
         End Try
@@ -1019,7 +1019,7 @@ Public Class bTDSMaster
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, pModule, g_modName)
+            Throw LANVOVEXError(ex, pModule, g_modName)
         End Try
     End Function
 
@@ -1039,7 +1039,7 @@ Public Class bTDSMaster
             InsUpdPayToGov = objData.InsUpdForGov(pStartDate, pEndDate, PaymentDate, PaymentBank, PaymentBranch, _
                                                   PaymentRemark, PaymentOperator, DailyAuto, GovPayNode, PaymentMode, branchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, pModule, g_modName)
+            Throw LANVOVEXError(ex, pModule, g_modName)
         Finally
             objData = Nothing
         End Try
@@ -1218,7 +1218,7 @@ Public Class bTDSMaster
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, pModule, g_modName)
+            Throw LANVOVEXError(ex, pModule, g_modName)
         Finally
             objData = Nothing
             objTDSCorrection = Nothing
@@ -1237,7 +1237,7 @@ ProcExit:
             objData = New dTDSMaster
             GetListForAddAutho = objData.GetListForAddAutho(pBranchId, pSpr)
         Catch ex As Exception
-            Throw VSTLError(ex, pModule, g_modName)
+            Throw LANVOVEXError(ex, pModule, g_modName)
         Finally
             objData = Nothing
         End Try
@@ -1251,7 +1251,7 @@ ProcExit:
             objData = New dTDSMaster
             GetListForPayByPartyAutho = objData.GetListForPayByPartyAutho(pBranchId, pSpr)
         Catch ex As Exception
-            Throw VSTLError(ex, pModule, g_modName)
+            Throw LANVOVEXError(ex, pModule, g_modName)
         Finally
             objData = Nothing
         End Try
@@ -1264,7 +1264,7 @@ ProcExit:
             objData = New dTDSMaster
             GetListForDeleteAutho = objData.GetListForDeleteAutho
         Catch ex As Exception
-            Throw VSTLError(ex, pModule, g_modName)
+            Throw LANVOVEXError(ex, pModule, g_modName)
         Finally
             objData = Nothing
         End Try
@@ -1277,7 +1277,7 @@ ProcExit:
             objData = New dTDSMaster
             GetListForPayToGovAuto = objData.GetListForPayToGovAuto(pBranchId, pSpr)
         Catch ex As Exception
-            Throw VSTLError(ex, pModule, g_modName)
+            Throw LANVOVEXError(ex, pModule, g_modName)
         Finally
             objData = Nothing
         End Try
@@ -1293,7 +1293,7 @@ ProcExit:
             rsTemp = objData.TDSPartySummary(pStDt, pEndDt, pStAcNo, pEndAcNo)
             Return rsTemp
         Catch ex As Exception
-            Throw VSTLError(ex, pModule, g_modName)
+            Throw LANVOVEXError(ex, pModule, g_modName)
         Finally
             rsTemp = Nothing
         End Try
@@ -1309,7 +1309,7 @@ ProcExit:
             rssumm = objData.GetTDSPaymentSummary(pStDt, pEndDt)
             GetTDSPaymentSummary = rssumm
         Catch ex As Exception
-            Throw VSTLError(ex, pModule, g_modName)
+            Throw LANVOVEXError(ex, pModule, g_modName)
         Finally
             rssumm = Nothing
             objData = Nothing
@@ -1344,7 +1344,7 @@ ProcExit:
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, pModule, g_modName)
+            Throw LANVOVEXError(ex, pModule, g_modName)
         Finally
             objDepositMast = Nothing
         End Try
@@ -1367,7 +1367,7 @@ ProcExit:
                 GetListForTDSQry = objGrid
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, pModule, g_modName)
+            Throw LANVOVEXError(ex, pModule, g_modName)
         Finally
             objGrid = Nothing
         End Try
@@ -1390,7 +1390,7 @@ ProcExit:
                 GetTDSAcList = objGrid
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, pModule, g_modName)
+            Throw LANVOVEXError(ex, pModule, g_modName)
         Finally
             objData = Nothing
             objGrid = Nothing
@@ -1419,7 +1419,7 @@ ProcExit:
 
             GetDataForTDSTallyRep = objData.GetDataForTDSTallyRep(GLACStr)
         Catch ex As Exception
-            Throw VSTLError(ex, pModule, g_modName)
+            Throw LANVOVEXError(ex, pModule, g_modName)
         Finally
             objData = Nothing
         End Try
@@ -1547,7 +1547,7 @@ ProcExit:
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, pModule, g_modName)
+            Throw LANVOVEXError(ex, pModule, g_modName)
         Finally
             objData = Nothing
         End Try
@@ -1820,7 +1820,7 @@ DepWiseReversal:
 
 ProcExit:
         Catch ex As Exception
-            Throw VSTLError(ex, pModule, g_modName)
+            Throw LANVOVEXError(ex, pModule, g_modName)
         Finally
             objRsDepMast = Nothing
             objRsAccount = Nothing
@@ -2012,7 +2012,7 @@ ProcExit:
             PostDlyVchForTDSAdd = blnPostSuccess
 
         Catch ex As Exception
-            Throw VSTLError(ex, pModule, g_modName)
+            Throw LANVOVEXError(ex, pModule, g_modName)
         Finally
             objAcTypes = Nothing
         End Try
@@ -2063,7 +2063,7 @@ ProcExit:
                 .InsertUpdateRecord(DataUpdateEnum.InsertData)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, pModule, g_modName)
+            Throw LANVOVEXError(ex, pModule, g_modName)
         Finally
             objTDSCorrection = Nothing
         End Try
@@ -2107,7 +2107,7 @@ ProcExit:
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, pModule, g_modName)
+            Throw LANVOVEXError(ex, pModule, g_modName)
         End Try
     End Function
 
@@ -2244,7 +2244,7 @@ ProcExit:
             PostDlyDiffEntriesForTDSMod = blnPostSuccess
 
         Catch ex As Exception
-            Throw VSTLError(ex, pModule, g_modName)
+            Throw LANVOVEXError(ex, pModule, g_modName)
         Finally
             objAcTypes = Nothing
         End Try
@@ -2268,7 +2268,7 @@ ProcExit:
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, pModule, g_modName)
+            Throw LANVOVEXError(ex, pModule, g_modName)
         Finally
             objDepositMast = Nothing
         End Try

@@ -204,7 +204,7 @@ Partial Public Class bTDSRatePattern
             Authorised = IIf(IsDBNull(rsMain.Rows(0)("Authorised").Value), 0, rsMain.Rows(0)("Authorised").Value)
         Catch exc As Exception
             ' Error Routine
-            Throw VSTLError(exc, "FillProperties", g_modName)
+            Throw LANVOVEXError(exc, "FillProperties", g_modName)
         End Try
     End Sub
     Private Sub FillRs()
@@ -236,7 +236,7 @@ Partial Public Class bTDSRatePattern
 
         Catch exc As Exception
             ' Error Routine
-            Throw VSTLError(exc, "FillRs", g_modName)
+            Throw LANVOVEXError(exc, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -255,7 +255,7 @@ Partial Public Class bTDSRatePattern
                 Return True
             End If
         Catch exc As Exception
-            Throw VSTLError(exc, "GetRecord", g_modName)
+            Throw LANVOVEXError(exc, "GetRecord", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -295,7 +295,7 @@ Partial Public Class bTDSRatePattern
             Return InsertUpdateRecord
 
         Catch exc As Exception
-            Throw VSTLError(exc, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(exc, "InsertUpdateRecord", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -332,7 +332,7 @@ Partial Public Class bTDSRatePattern
 
             Return True
         Catch exc As Exception
-            Throw VSTLError(exc, "UpdateRateChange", g_modName)
+            Throw LANVOVEXError(exc, "UpdateRateChange", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -352,7 +352,7 @@ Partial Public Class bTDSRatePattern
                 Return True
             End If
         Catch exc As Exception
-            Throw VSTLError(exc, "GetRecordForRateChange", g_modName)
+            Throw LANVOVEXError(exc, "GetRecordForRateChange", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -373,7 +373,7 @@ Partial Public Class bTDSRatePattern
                 Return Nothing
             End If
         Catch exc As Exception
-            Throw VSTLError(exc, "GetList", g_modName)
+            Throw LANVOVEXError(exc, "GetList", g_modName)
         Finally
             objData = Nothing
             rsDetail = Nothing
@@ -394,7 +394,7 @@ Partial Public Class bTDSRatePattern
                 Return Nothing
             End If
         Catch exc As Exception
-            Throw VSTLError(exc, "GetListForAuthorisation", g_modName)
+            Throw LANVOVEXError(exc, "GetListForAuthorisation", g_modName)
         Finally
             objData = Nothing
             rsDetail = Nothing
@@ -421,7 +421,7 @@ Partial Public Class bTDSRatePattern
             End If
         Catch exc As Exception
             ' Error Routine
-            Throw VSTLError(exc, "PassReject", g_modName)
+            Throw LANVOVEXError(exc, "PassReject", g_modName)
         Finally
 
         End Try

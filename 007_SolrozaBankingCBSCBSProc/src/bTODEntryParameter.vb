@@ -15,7 +15,7 @@ Public Class bTODEntryParameter
     Implements IDisposable
 
     ''' <summary>
-    ''' Module name passed to VSTLError, so rethrown errors show which class they came from.
+    ''' Module name passed to LANVOVEXError, so rethrown errors show which class they came from.
     ''' </summary>
     Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bTODEntryParameter"
     Private mvarTODAllowedUpToTotLimit As Decimal
@@ -180,7 +180,7 @@ Public Class bTODEntryParameter
     ''' Copies row 0 of rsMain into the properties and turns NULL columns into 0. Values are
     ''' converted implicitly under Option Strict Off, so a stored value outside a property's
     ''' type range, such as above 32767 for a Short, raises an error that is rethrown through
-    ''' VSTLError.
+    ''' LANVOVEXError.
     ''' </summary>
     Private Sub FillProperties()
 
@@ -205,7 +205,7 @@ Public Class bTODEntryParameter
             TODRateAbove = IIf(IsDBNull(rsMain.Rows(0)("TODRateAbove")), 0, rsMain.Rows(0)("TODRateAbove"))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
     ''' <summary>
@@ -237,12 +237,12 @@ Public Class bTODEntryParameter
             dr("TodDaysAbove") = TodDaysAbove
             dr("TODRateAbove") = TODRateAbove
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRS", g_modName)
+            Throw LANVOVEXError(ex, "FillRS", g_modName)
         End Try
     End Sub
     ''' <summary>
     ''' Saves the property values to the stored record for the account type. Errors from any
-    ''' step are rethrown through VSTLError with this method's name.
+    ''' step are rethrown through LANVOVEXError with this method's name.
     ''' </summary>
     Public Function InsertUpdateRecord(ByVal UpdateMode As EnumClass.DataUpdateEnum) As Boolean
         Dim Ret As Boolean
@@ -267,14 +267,14 @@ Public Class bTODEntryParameter
             End If
             InsertUpdateRecord = Ret
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
     ''' <summary>
     ''' Writes one change-history entry for each field whose stored value in row 0 differs from
     ''' the current property value. It assumes rsMain holds at least one row; with an empty
-    ''' table the Rows(0) read throws and is rethrown through VSTLError.
+    ''' table the Rows(0) read throws and is rethrown through LANVOVEXError.
     ''' </summary>
     Private Sub RecordChanges()
         Dim IsModified As Boolean   'added for change history tracking
@@ -402,7 +402,7 @@ Public Class bTODEntryParameter
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", g_modName)
+            Throw LANVOVEXError(ex, "RecordChanges", g_modName)
         End Try
 
     End Sub
@@ -421,7 +421,7 @@ Public Class bTODEntryParameter
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
     Public Sub Dispose() Implements IDisposable.Dispose

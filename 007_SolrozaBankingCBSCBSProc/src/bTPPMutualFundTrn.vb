@@ -35,7 +35,7 @@ Public Class bTppMutualFundTrn
 		Try 
 			' Only row 0 is read. A NULL column becomes 0 or False, but TrnDate stays DBNull.
 			' Values go through Object, so a Status or Authorised value outside 0-255 throws and
-			' is wrapped by VSTLError.
+			' is wrapped by LANVOVEXError.
 			TrnDate = IIf(IsDBNull(rsMain.Rows(0).Item("TrnDate")), DBNull.Value, rsMain.Rows(0).Item("TrnDate"))
 			AcNo = IIf(IsDBNull(rsMain.Rows(0).Item("Acno")), 0, rsMain.Rows(0).Item("Acno"))
 			DailyAuto = IIf(IsDBNull(rsMain.Rows(0).Item("DailyAuto")), 0, rsMain.Rows(0).Item("DailyAuto"))
@@ -60,7 +60,7 @@ Public Class bTppMutualFundTrn
 			Status = IIf(IsDBNull(rsMain.Rows(0).Item("Status")), 0, rsMain.Rows(0).Item("Status"))
 			Authorised = IIf(IsDBNull(rsMain.Rows(0).Item("Authorised")), 0, rsMain.Rows(0).Item("Authorised"))
 		Catch ex As Exception
-			Throw VSTLError(ex, "FillProperties", g_modName)
+			Throw LANVOVEXError(ex, "FillProperties", g_modName)
 		End Try
 	End Sub
 	
@@ -95,7 +95,7 @@ Public Class bTppMutualFundTrn
 				.Rows(0).Item("Authorised") = Authorised
 			End With
 		Catch ex As Exception
-			Throw VSTLError(ex, "FillRs", g_modName)
+			Throw LANVOVEXError(ex, "FillRs", g_modName)
 		End Try
 	End Sub
 	
@@ -112,7 +112,7 @@ Public Class bTppMutualFundTrn
 				GetRecordByDailyAuto = True
 			End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetRecordByDailyAuto", g_modName)
+			Throw LANVOVEXError(ex, "GetRecordByDailyAuto", g_modName)
 		Finally
 			rsTemp = Nothing
 		End Try
@@ -131,7 +131,7 @@ Public Class bTppMutualFundTrn
                 GetRecordByTPPAuto = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByTPPAuto", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordByTPPAuto", g_modName)
         Finally
             rsTemp = Nothing
         End Try
@@ -158,7 +158,7 @@ Public Class bTppMutualFundTrn
 			End If
 			Exit Function
 		Catch ex As Exception
-			Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+			Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
 		Finally
 			rsTemp = Nothing
 		End Try
@@ -171,7 +171,7 @@ Public Class bTppMutualFundTrn
             GetList = rsTemp.GetList
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         Finally
             rsTemp = Nothing
         End Try

@@ -58,7 +58,7 @@ Public Class bTaxLocation
 
             End With
         Catch ex As Exception
-            Throw (VSTLError(ex, "FillProperties", gModuleName))
+            Throw (LANVOVEXError(ex, "FillProperties", gModuleName))
         End Try
     End Sub
 
@@ -77,7 +77,7 @@ Public Class bTaxLocation
 
             End With
         Catch ex As Exception
-            Throw (VSTLError(ex, "FillRs", gModuleName))
+            Throw (LANVOVEXError(ex, "FillRs", gModuleName))
         End Try
     End Sub
 
@@ -100,7 +100,7 @@ Public Class bTaxLocation
             oData = Nothing
 
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetRecord", gModuleName))
+            Throw (LANVOVEXError(ex, "GetRecord", gModuleName))
 
         End Try
     End Function
@@ -145,7 +145,7 @@ public    Function InsertUpdateRecord(ByRef UpdateMode As DataUpdateEnum) As Boo
             End If
 
         Catch ex As Exception
-            Throw (VSTLError(ex, "InsertUpdateRecord", gModuleName))
+            Throw (LANVOVEXError(ex, "InsertUpdateRecord", gModuleName))
         Finally
             oData = Nothing
         End Try
@@ -158,7 +158,7 @@ public    Function InsertUpdateRecord(ByRef UpdateMode As DataUpdateEnum) As Boo
 
             GetList = objData.GetList()
         Catch ex As Exception
-            Throw (VSTLError(ex, "GetList", gModuleName))
+            Throw (LANVOVEXError(ex, "GetList", gModuleName))
         Finally
             objData = Nothing
         End Try
@@ -196,7 +196,7 @@ public    Function InsertUpdateRecord(ByRef UpdateMode As DataUpdateEnum) As Boo
             End With
 
         Catch ex As Exception
-            Throw (VSTLError(ex, "RecordChanges", gModuleName))
+            Throw (LANVOVEXError(ex, "RecordChanges", gModuleName))
         End Try
     End Sub
 

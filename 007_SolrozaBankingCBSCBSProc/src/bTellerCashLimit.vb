@@ -95,7 +95,7 @@ Public Class bTellerCashLimit
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     'Fill in the recordset
@@ -112,7 +112,7 @@ Public Class bTellerCashLimit
                 .Rows(0).Item("Status") = IIf(Status = 0, 0, Status)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -138,7 +138,7 @@ Public Class bTellerCashLimit
             End If
             datDetails = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
 
     End Function
@@ -160,7 +160,7 @@ Public Class bTellerCashLimit
             End If
 
             ' For an update, rsMain must already hold the row from an earlier GetRecord. Otherwise
-            ' FillRs fails and the error is rethrown through VSTLError.
+            ' FillRs fails and the error is rethrown through LANVOVEXError.
             Call FillRs()
 
             InsertUpdateRecord = datDetails.InsertUpdateRecord(rsMain)
@@ -170,7 +170,7 @@ Public Class bTellerCashLimit
             datDetails = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     Public Function GetList() As DataTable
@@ -181,7 +181,7 @@ Public Class bTellerCashLimit
             dt = daTell.GetList()
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             ' Clearing dt here does not affect the caller, because Return has already taken the
             ' reference.
@@ -197,7 +197,7 @@ Public Class bTellerCashLimit
             dt = daTell.GetAuthorisedList()
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             dt = Nothing
             daTell = Nothing
@@ -264,7 +264,7 @@ Public Class bTellerCashLimit
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         Finally
             bRN = Nothing
             changeHist = Nothing
@@ -279,7 +279,7 @@ Public Class bTellerCashLimit
             dt = daDAct.UpdateRecord(pUser)
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             dt = Nothing
             daDAct = Nothing

@@ -3,9 +3,9 @@ Option Explicit On
 Imports Solroza.Banking.CBS.CBSData
 Imports Solroza.Banking.CBS.Enums.EnumClass
 Imports System.Transactions
-Imports Solroza.Banking.CBS.BusinessCommon.CM
-Imports Solroza.Banking.CBS.BusinessCommon.CommonDB
-Imports Solroza.Banking.CBS.BusinessCommon.CBSBusinessFn
+Imports Solroza.Banking.CBS.CBSProc.BusinessCommon.CM
+Imports Solroza.Banking.CBS.CBSProc.BusinessCommon.CommonDB
+Imports Solroza.Banking.CBS.CBSProc.BusinessCommon.CBSBusinessFn
 Imports System.Web
 
 ''' <summary>
@@ -334,7 +334,7 @@ Public Class bTerminals
         Try
             GetTerminalNo = objDB.GetTerminalNo(NodeID, lngBranchcode, intUserCode, blnFromPageLoad, intBranchcode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTerminalNo", g_modName)
+            Throw LANVOVEXError(ex, "GetTerminalNo", g_modName)
         End Try
     End Function
 
@@ -353,7 +353,7 @@ Public Class bTerminals
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -375,7 +375,7 @@ Public Class bTerminals
             objDB = Nothing
             Return TerminalDetached
         Catch ex As Exception
-            Throw VSTLError(ex, "DetachTerminal", g_modName)
+            Throw LANVOVEXError(ex, "DetachTerminal", g_modName)
         End Try
     End Function
 
@@ -408,7 +408,7 @@ Public Class bTerminals
             blnUpdateCashier = False
             InsertUpdateRecord = blnSucess
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -534,7 +534,7 @@ Public Class bTerminals
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", g_modName)
+            Throw LANVOVEXError(ex, "RecordChanges", g_modName)
         End Try
     End Sub
     ''' <summary>
@@ -654,7 +654,7 @@ Public Class bTerminals
             rsList = objDB.GetList(iListTp, BranchID)
             GetList = rsList
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         End Try
     End Function
 
@@ -663,7 +663,7 @@ Public Class bTerminals
             Try
                 TotalTermials = objDB.CountTotalTerminals()
             Catch ex As Exception
-                Throw VSTLError(ex, "TotalTerminals", g_modName)
+                Throw LANVOVEXError(ex, "TotalTerminals", g_modName)
             End Try
         End Get
     End Property
@@ -734,7 +734,7 @@ Public Class bTerminals
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
         Finally
             objOldTrans = Nothing
             oCashier = Nothing
@@ -751,7 +751,7 @@ Public Class bTerminals
             End If
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetNodeFromCashierNo", g_modName)
+            Throw LANVOVEXError(ex, "GetNodeFromCashierNo", g_modName)
         End Try
     End Function
 
@@ -765,7 +765,7 @@ Public Class bTerminals
             End If
             GetBusyTerminalsList = rsList
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBusyTerminalsList", g_modName)
+            Throw LANVOVEXError(ex, "GetBusyTerminalsList", g_modName)
         End Try
 
     End Function
@@ -775,7 +775,7 @@ Public Class bTerminals
             rsList = objDB.GetCashierList(pBranchCode)
             GetCashierList = rsList
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCashierList", g_modName)
+            Throw LANVOVEXError(ex, "GetCashierList", g_modName)
         End Try
 
     End Function
@@ -792,7 +792,7 @@ Public Class bTerminals
                 SetForcibleLogOut = objDB.InsertUpdateRecord(rsTerm)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "SetForcibleLogOut", g_modName)
+            Throw LANVOVEXError(ex, "SetForcibleLogOut", g_modName)
         End Try
 
     End Function
@@ -800,14 +800,14 @@ Public Class bTerminals
         Try
             objDB.UpdateUserForTerminal(pUserid, pNodeId, pIsForLogin)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateUserForTerminal", g_modName)
+            Throw LANVOVEXError(ex, "UpdateUserForTerminal", g_modName)
         End Try
     End Function
     Public Function UpdateBrCodeCurrinTerminal(ByVal TerminalNumber As Integer, ByVal pBranchCode As Integer, ByVal pCurrCode As String, Optional ByVal intMacAuto As Integer = 0, Optional ByVal strMACAddress As String = "") As Integer
         Try
             objDB.UpdateBrCodeCurrinTerminal(TerminalNumber, pBranchCode, pCurrCode, intMacAuto, strMACAddress)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateBrCodeCurrinTerminal", g_modName)
+            Throw LANVOVEXError(ex, "UpdateBrCodeCurrinTerminal", g_modName)
         End Try
     End Function
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -1007,7 +1007,7 @@ Public Class bTerminals
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "Pass", g_modName)
+            Throw LANVOVEXError(ex, "Pass", g_modName)
         Finally
             objDB = Nothing
         End Try
@@ -1041,7 +1041,7 @@ Public Class bTerminals
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "Reject", g_modName)
+            Throw LANVOVEXError(ex, "Reject", g_modName)
         Finally
             objDB = Nothing
             objCH = Nothing
@@ -1083,7 +1083,7 @@ Public Class bTerminals
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "ReverseOldTerminalsValues", g_modName)
+            Throw LANVOVEXError(ex, "ReverseOldTerminalsValues", g_modName)
         Finally
             objDB = Nothing
             rsOldValues = Nothing

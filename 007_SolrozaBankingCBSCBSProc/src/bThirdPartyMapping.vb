@@ -48,7 +48,7 @@ Public Class bThirdPartyMapping
         Try
             With rsMain
                 ' Only the first row is read; when rsMain is Nothing or empty the error is
-                ' rethrown through VSTLError. Null columns become 0, or an empty string for
+                ' rethrown through LANVOVEXError. Null columns become 0, or an empty string for
                 ' PartyName.
                 Auto = IIf(IsDBNull(.Rows(0)("Auto")) = True, 0, .Rows(0)("Auto"))
                 Acno = IIf(IsDBNull(.Rows(0)("Acno")) = True, 0, .Rows(0)("Acno"))
@@ -56,7 +56,7 @@ Public Class bThirdPartyMapping
                 Status = IIf(IsDBNull(.Rows(0)("Status")) = True, 0, .Rows(0)("Status"))
             End With
         Catch exp As Exception
-            Throw VSTLError(exp, "FillProperties", gModuleName)
+            Throw LANVOVEXError(exp, "FillProperties", gModuleName)
         End Try
     End Sub
     Private Sub FillRs()
@@ -70,7 +70,7 @@ Public Class bThirdPartyMapping
                 .Rows(0)("Status") = IIf(Status = 0, 0, Status)
             End With
         Catch exp As Exception
-            Throw VSTLError(exp, "FillRs", gModuleName)
+            Throw LANVOVEXError(exp, "FillRs", gModuleName)
         End Try
     End Sub
     Public Function GetList(ByVal AcNo As Double) As DataTable
@@ -81,7 +81,7 @@ Public Class bThirdPartyMapping
             rsTmp = DB.GetList(AcNo)
             Return rsTmp
         Catch exp As Exception
-            Throw VSTLError(exp, "GetList", gModuleName)
+            Throw LANVOVEXError(exp, "GetList", gModuleName)
         Finally
             rsTmp = Nothing
             DB = Nothing
@@ -103,7 +103,7 @@ Public Class bThirdPartyMapping
             End If
             DB = Nothing
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecord", gModuleName)
+            Throw LANVOVEXError(exp, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -131,7 +131,7 @@ Public Class bThirdPartyMapping
             FillProperties()
             DB = Nothing
         Catch exp As Exception
-            Throw VSTLError(exp, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(exp, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     Public Function AutoNo() As Integer
@@ -139,7 +139,7 @@ Public Class bThirdPartyMapping
         Try
             AutoNo = DB.GetAutoNo
         Catch exp As Exception
-            Throw VSTLError(exp, "AutoNo", gModuleName)
+            Throw LANVOVEXError(exp, "AutoNo", gModuleName)
         Finally
             DB = Nothing
         End Try

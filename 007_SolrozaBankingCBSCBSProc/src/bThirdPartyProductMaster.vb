@@ -344,7 +344,7 @@ Public Class bThirdPartyProductMaster
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -386,7 +386,7 @@ Public Class bThirdPartyProductMaster
             dr.Item("BrokerCommPLAcNo") = IIf(BrokerCommPLAcNo = 0, DBNull.Value, BrokerCommPLAcNo)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -409,7 +409,7 @@ Public Class bThirdPartyProductMaster
             FillOtherProperties()
             GetRecord = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -427,7 +427,7 @@ Public Class bThirdPartyProductMaster
             mvarAcName = IIf(mvarAcno = 0, "", GetAcNameForAcNo(mvarAcno))
             mvarBorkerCommPLAcName = IIf(mvarBrokerCommPLAcNo = 0, "", GetAcNameForAcNo(mvarBrokerCommPLAcNo))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillOtherProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillOtherProperties", g_modName)
         End Try
     End Sub
 
@@ -464,7 +464,7 @@ Public Class bThirdPartyProductMaster
                 FillProperties()
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -476,7 +476,7 @@ Public Class bThirdPartyProductMaster
             objData = New CBSData.dThirdPartyProductMaster
             GetList = objData.GetList
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -492,7 +492,7 @@ Public Class bThirdPartyProductMaster
             objData = New CBSData.dThirdPartyProductMaster
             GetList = objData.GetList(pSubtype)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         Finally
             objData = Nothing
         End Try

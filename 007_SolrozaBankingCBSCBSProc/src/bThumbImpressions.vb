@@ -7,7 +7,7 @@ Imports Solroza.Banking.CBS.CBSData
 ''' <summary>
 ''' Business object for one fingerprint record held in rsMain, plus batch listing, status checks and
 ''' batch pass or reject. The list and check methods pass straight to dThumbImpressions and wrap any
-''' exception with VSTLError and the method name.
+''' exception with LANVOVEXError and the method name.
 ''' </summary>
 Public Class bThumbImpressions
     Inherits BusinessCommon
@@ -299,7 +299,7 @@ Public Class bThumbImpressions
             With rsMain.Rows(0)
                 ' Each value comes back as Object and, with Option Strict Off, is converted at run
                 ' time. A value that does not fit the field type raises an error that is wrapped
-                ' by VSTLError. IIf evaluates both branches, which does no harm here because
+                ' by LANVOVEXError. IIf evaluates both branches, which does no harm here because
                 ' reading a NULL column does not fail.
                 mvarAuto = IIf(IsDBNull(.Item("Auto")), 0, .Item("Auto"))
                 mvarBatchId = IIf(IsDBNull(.Item("BatchId")), 0, .Item("BatchId"))
@@ -329,7 +329,7 @@ Public Class bThumbImpressions
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
         '---------------------------------------------------------------------
     End Sub
@@ -388,7 +388,7 @@ Public Class bThumbImpressions
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
         '---------------------------------------------------------------------
     End Sub
@@ -425,7 +425,7 @@ Public Class bThumbImpressions
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             objThumbImpressions = Nothing
         End Try
@@ -477,7 +477,7 @@ Public Class bThumbImpressions
             mvarAuto = rsMain.Rows(0)("Auto")
             InsertUpdateRecord = blnReturn
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             objThumbImpressions = Nothing
         End Try
@@ -503,7 +503,7 @@ Public Class bThumbImpressions
             Dim objThumbImpressions As New dThumbImpressions
             GetListByBatchId = objThumbImpressions.GetListByBatchId(pBatchId)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListByBatchId", gModuleName)
+            Throw LANVOVEXError(ex, "GetListByBatchId", gModuleName)
         End Try
         '---------------------------------------------------------------------
     End Function
@@ -528,7 +528,7 @@ Public Class bThumbImpressions
             Dim objThumbImpressions As New dThumbImpressions
             GetNextBatchId = objThumbImpressions.GetNextBatchId
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextBatchId", gModuleName)
+            Throw LANVOVEXError(ex, "GetNextBatchId", gModuleName)
         End Try
         '---------------------------------------------------------------------
     End Function
@@ -553,7 +553,7 @@ Public Class bThumbImpressions
             Dim objThumbImpressions As New dThumbImpressions
             GetListForSignatory = objThumbImpressions.GetListForSignatory(pAcno, pSignNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForSignatory", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForSignatory", gModuleName)
         End Try
         '---------------------------------------------------------------------
     End Function
@@ -578,7 +578,7 @@ Public Class bThumbImpressions
             Dim objThumbImpressions As New dThumbImpressions
             GetListForCustomer = objThumbImpressions.GetListForCustomer(pCustNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForCustomer", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForCustomer", gModuleName)
         End Try
         '---------------------------------------------------------------------
     End Function
@@ -603,7 +603,7 @@ Public Class bThumbImpressions
             Dim objThumbImpressions As New dThumbImpressions
             GetListForUser = objThumbImpressions.GetListForUser(pUserId)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForUser", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForUser", gModuleName)
         End Try
         '---------------------------------------------------------------------
     End Function
@@ -632,7 +632,7 @@ Public Class bThumbImpressions
             Dim objThumbImpressions As New dThumbImpressions
             IsSignatoryThumbUnAuthorised = objThumbImpressions.IsSignatoryThumbUnAuthorised(pAcno, pSignNo, pUnAuthoBatchNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "IsSignatoryThumbUnAuthorised", gModuleName)
+            Throw LANVOVEXError(ex, "IsSignatoryThumbUnAuthorised", gModuleName)
         End Try
         '---------------------------------------------------------------------
     End Function
@@ -660,7 +660,7 @@ Public Class bThumbImpressions
             Dim objThumbImpressions As New dThumbImpressions
             IsUserThumbUnAuthorised = objThumbImpressions.IsUserThumbUnAuthorised(pUserID, pUnAuthoBatchNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "IsUserThumbUnAuthorised", gModuleName)
+            Throw LANVOVEXError(ex, "IsUserThumbUnAuthorised", gModuleName)
         End Try
         '---------------------------------------------------------------------
     End Function
@@ -689,7 +689,7 @@ Public Class bThumbImpressions
             Dim objThumbImpressions As New dThumbImpressions
             IsCustomerThumbUnAuthorised = objThumbImpressions.IsCustomerThumbUnAuthorised(pCustNo, pUnAuthoBatchNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "IsCustomerThumbUnAuthorised", gModuleName)
+            Throw LANVOVEXError(ex, "IsCustomerThumbUnAuthorised", gModuleName)
         End Try
         '---------------------------------------------------------------------
     End Function
@@ -808,7 +808,7 @@ Public Class bThumbImpressions
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "PassRejectRecord", gModuleName)
+            Throw LANVOVEXError(ex, "PassRejectRecord", gModuleName)
         Finally
             ' Runs on every exit, including the early returns above. The table is local, so
             ' clearing and disposing it affects no other caller. The Nothing check covers a

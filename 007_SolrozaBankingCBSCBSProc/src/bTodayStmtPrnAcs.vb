@@ -69,7 +69,7 @@ Public Class bTodayStmtPrnAcs
             End If
             GetStatmentDetails = dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetStatmentDetails", g_modName)
+            Throw LANVOVEXError(ex, "GetStatmentDetails", g_modName)
         Finally
             objData = Nothing
             ' Clearing the local does not clear the table already assigned to the function result.
@@ -84,7 +84,7 @@ Public Class bTodayStmtPrnAcs
             objData = New dTodayStmtPrnAcs()
             SetStatusMark = objData.SetStatusMark(pCustId, pAcNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "SetStatusMark", g_modName)
+            Throw LANVOVEXError(ex, "SetStatusMark", g_modName)
         Finally
             objData = Nothing
         End Try

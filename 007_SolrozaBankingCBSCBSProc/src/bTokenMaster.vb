@@ -113,7 +113,7 @@ Public Class bTokenMaster
             OperatorID = IIf(IsDBNull(rsMain.Rows(0)("Operator")), 0, rsMain.Rows(0)("Operator"))
             Supervisor = IIf(IsDBNull(rsMain.Rows(0)("Supervisor")), 0, rsMain.Rows(0)("Supervisor"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -135,7 +135,7 @@ Public Class bTokenMaster
             dr("Operator") = IIf(OperatorID = 0, System.DBNull.Value, OperatorID)
             dr("Supervisor") = IIf(Supervisor = 0, System.DBNull.Value, Supervisor)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -153,7 +153,7 @@ Public Class bTokenMaster
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -200,7 +200,7 @@ Public Class bTokenMaster
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -222,7 +222,7 @@ Public Class bTokenMaster
             dt = objData.GetList(BranchCode)
             GetList = dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         Finally
             objData = Nothing
             dt = Nothing
@@ -238,7 +238,7 @@ Public Class bTokenMaster
             dt = objData.GetUsedTokens(BranchCode)
             GetUsedTokens = dt
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUsedTokens", g_modName)
+            Throw LANVOVEXError(ex, "GetUsedTokens", g_modName)
         Finally
             objData = Nothing
             dt = Nothing
@@ -252,7 +252,7 @@ Public Class bTokenMaster
             objData = New dTokenMaster
             CheckDuplicate = objData.CheckDuplicate(BranchCode, TokenNum)
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckDuplicate", g_modName)
+            Throw LANVOVEXError(ex, "CheckDuplicate", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -265,7 +265,7 @@ Public Class bTokenMaster
             objData = New dTokenMaster
             GetUnUsedTokens = objData.GetUnUsedTokens(BranchID)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnUsedTokens", g_modName)
+            Throw LANVOVEXError(ex, "GetUnUsedTokens", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -298,7 +298,7 @@ Public Class bTokenMaster
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
         End Try
     End Function
 
@@ -324,7 +324,7 @@ Public Class bTokenMaster
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ReleaseToken", g_modName)
+            Throw LANVOVEXError(ex, "ReleaseToken", g_modName)
         End Try
     End Function
 

@@ -1,7 +1,7 @@
 Imports Solroza.Banking.CBS.CBSData
 ''' <summary>
 ''' Business wrapper over dTouchScreen for touch-screen inquiries. Each call makes a new data
-''' object, and errors are rethrown through VSTLError with the method and module names.
+''' object, and errors are rethrown through LANVOVEXError with the method and module names.
 ''' </summary>
 Public Class bTouchScreen
     Inherits BusinessCommon
@@ -87,7 +87,7 @@ Public Class bTouchScreen
             Return d.GetTScrAcLstGrid(lngCustNo)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTScrAcLstGrid", g_modName)
+            Throw LANVOVEXError(ex, "GetTScrAcLstGrid", g_modName)
         Finally
             d = Nothing
         End Try
@@ -124,7 +124,7 @@ Public Class bTouchScreen
             End If
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTScrBalInq", g_modName)
+            Throw LANVOVEXError(ex, "GetTScrBalInq", g_modName)
         Finally
             d = Nothing
         End Try
@@ -139,7 +139,7 @@ Public Class bTouchScreen
             d = New dTouchScreen
             Return d.FDRatePattern(intRatePattern, pBranchId)
         Catch ex As Exception
-            Throw VSTLError(ex, "FDRatePattern", g_modName)
+            Throw LANVOVEXError(ex, "FDRatePattern", g_modName)
         Finally
             d = Nothing
         End Try
@@ -149,7 +149,7 @@ Public Class bTouchScreen
             Dim d As New dTouchScreen
             Return d.FDRatePatternNew(intRatePattern, pWorkingdate)
         Catch ex As Exception
-            Throw VSTLError(ex, "FDRatePatternNew", g_modName)
+            Throw LANVOVEXError(ex, "FDRatePatternNew", g_modName)
         End Try
     End Function
 End Class

@@ -65,7 +65,7 @@ Public Class bTppInsuranceTrn
                 Authorised = IIf(IsDBNull(.Rows(0)("Authorised")), 0, .Rows(0)("Authorised"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -96,7 +96,7 @@ Public Class bTppInsuranceTrn
                 .Rows(0)("Authorised") = Authorised
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -115,7 +115,7 @@ Public Class bTppInsuranceTrn
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByDailyAuto", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordByDailyAuto", g_modName)
         Finally
             d = Nothing
         End Try
@@ -134,7 +134,7 @@ Public Class bTppInsuranceTrn
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByTPPAuto", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordByTPPAuto", g_modName)
         Finally
             d = Nothing
         End Try
@@ -166,7 +166,7 @@ Public Class bTppInsuranceTrn
             End If
             Return bln
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             d = Nothing
         End Try
@@ -179,7 +179,7 @@ Public Class bTppInsuranceTrn
             d = New dTppInsuranceTrn
             Return d.GetList()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         Finally
             d = Nothing
         End Try

@@ -18,7 +18,7 @@ Public Class bTranSociety
         Try
             Return objdTranSociety.GetRecord(strSql)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             objdTranSociety = Nothing
         End Try
@@ -42,7 +42,7 @@ Public Class bTranSociety
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetResolutionNumber", g_modName)
+            Throw LANVOVEXError(ex, "GetResolutionNumber", g_modName)
         End Try
     End Function
 
@@ -51,7 +51,7 @@ Public Class bTranSociety
         Try
             Return objdTranSociety.GetMemberAcList(dblAcno)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMemberAcList", g_modName)
+            Throw LANVOVEXError(ex, "GetMemberAcList", g_modName)
         End Try
     End Function
 
@@ -60,7 +60,7 @@ Public Class bTranSociety
         Try
             Return objdTranSociety.GetDistAcList(mCustNo, ResolutionNumber)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDistAcList", g_modName)
+            Throw LANVOVEXError(ex, "GetDistAcList", g_modName)
         End Try
     End Function
 
@@ -69,7 +69,7 @@ Public Class bTranSociety
         Try
             Return objdTranSociety.GetSocietyAcList(ResolutionNumber)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSocietyAcList", g_modName)
+            Throw LANVOVEXError(ex, "GetSocietyAcList", g_modName)
         End Try
     End Function
 
@@ -78,7 +78,7 @@ Public Class bTranSociety
         Try
             Return objdTranSociety.GetDirectSociety(acno)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSocietyAcList", g_modName)
+            Throw LANVOVEXError(ex, "GetSocietyAcList", g_modName)
         End Try
     End Function
 
@@ -95,7 +95,7 @@ Public Class bTranSociety
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertIntoTrnDividendDtl", g_modName)
+            Throw LANVOVEXError(ex, "InsertIntoTrnDividendDtl", g_modName)
         End Try
     End Function
 
@@ -107,7 +107,7 @@ Public Class bTranSociety
         Try
             Return objdTranSociety.GetMemberDetails(acno, socMember)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMemberDetails", g_modName)
+            Throw LANVOVEXError(ex, "GetMemberDetails", g_modName)
         End Try
     End Function
 
@@ -120,7 +120,7 @@ Public Class bTranSociety
         Try
             Return objdTranSociety.RollBackDailyEntry(tdBatchNo, ScrollId)
         Catch ex As Exception
-            Throw VSTLError(ex, "RollBackDailyEntry", g_modName)
+            Throw LANVOVEXError(ex, "RollBackDailyEntry", g_modName)
         End Try
     End Function
 
@@ -129,7 +129,7 @@ Public Class bTranSociety
         Try
             Return objdTranSociety.TrnSocietyDividendData(tdBatchNo, ScrollId)
         Catch ex As Exception
-            Throw VSTLError(ex, "TrnSocietyDividendData", g_modName)
+            Throw LANVOVEXError(ex, "TrnSocietyDividendData", g_modName)
         End Try
     End Function
 

@@ -84,7 +84,7 @@ Public Class bTransactionType
             AdviceFlag = IIf(IsDBNull(rsMain.Rows(0).Item("AdviceFlag")) = True, 0, rsMain.Rows(0).Item("AdviceFlag"))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
     'Fills up a disconnected recordset from the given property values
@@ -100,7 +100,7 @@ Public Class bTransactionType
             dr("Transfer") = IIf(Transfer = 0, DBNull.Value, Transfer)
             dr("AdviceFlag") = IIf(AdviceFlag = 0, DBNull.Value, AdviceFlag)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -118,7 +118,7 @@ Public Class bTransactionType
                 GetRecord = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             dTransactionType = Nothing
         End Try
@@ -150,7 +150,7 @@ Public Class bTransactionType
                 InsertUpdateRecord = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
     Private Sub RecordChanges()
@@ -212,7 +212,7 @@ Public Class bTransactionType
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", g_modName)
+            Throw LANVOVEXError(ex, "RecordChanges", g_modName)
         End Try
     End Sub
     Public Function GetList(ByVal intListOpt As Solroza.Banking.CBS.Enums.EnumClass.myListOptions, ByVal TrnType As Solroza.Banking.CBS.Enums.EnumClass.TransactionTypeEnum) As DataTable
@@ -221,7 +221,7 @@ Public Class bTransactionType
             CBSData = New CBSData.dTransactionType
             GetList = CBSData.GetList(intListOpt, TrnType)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         End Try
     End Function
 End Class

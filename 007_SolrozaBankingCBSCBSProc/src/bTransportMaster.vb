@@ -46,7 +46,7 @@ Public Class bTransportMaster
             Supervisor = IIf(IsDBNull(rsMain.Rows(0)("supervisor")), 0, rsMain.Rows(0)("supervisor"))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
 
     End Sub
@@ -163,7 +163,7 @@ Public Class bTransportMaster
             dr("supervisor") = IIf(Supervisor = 0, DBNull.Value, Supervisor)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
 
     End Sub
@@ -191,7 +191,7 @@ Public Class bTransportMaster
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             objMain = Nothing
         End Try
@@ -217,7 +217,7 @@ Public Class bTransportMaster
                 Code = mRunningNum.NextNumber(RunningNumbersEnum.TransportMaster)
             Else
                 ' Code and BranchCode must already identify a stored record; Rows(0) throws when
-                ' none matches, and the error is rethrown through VSTLError.
+                ' none matches, and the error is rethrown through LANVOVEXError.
                 rsMain = objMain.GetRecord(Code, BranchCode)
                 dr = rsMain.Rows(0)
             End If
@@ -228,7 +228,7 @@ Public Class bTransportMaster
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             objMain = Nothing
         End Try
@@ -247,7 +247,7 @@ Public Class bTransportMaster
             GetList = objMain.GetList(intListOpt)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         Finally
             objMain = Nothing
         End Try
@@ -291,7 +291,7 @@ Public Class bTransportMaster
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
         Finally
             objMain = Nothing
             rs = Nothing
@@ -310,7 +310,7 @@ Public Class bTransportMaster
             GetUnAuthoList = objMain.GetUnAuthoList(BrCode)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthoList", g_modName)
+            Throw LANVOVEXError(ex, "GetUnAuthoList", g_modName)
         Finally
             objMain = Nothing
         End Try
@@ -345,7 +345,7 @@ Public Class bTransportMaster
 
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "PassReject", g_modName)
+            Throw LANVOVEXError(ex, "PassReject", g_modName)
         End Try
 
 

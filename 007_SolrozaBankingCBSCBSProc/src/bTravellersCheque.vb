@@ -194,7 +194,7 @@ Public Class bTravellersCheque
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRS", gModuleName)
+            Throw LANVOVEXError(ex, "FillRS", gModuleName)
         End Try
     End Sub
 
@@ -222,7 +222,7 @@ Public Class bTravellersCheque
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -246,7 +246,7 @@ Public Class bTravellersCheque
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByCashierAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByCashierAuto", gModuleName)
         Finally
             l_dTravellersCheque = Nothing
         End Try
@@ -267,7 +267,7 @@ Public Class bTravellersCheque
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByDailyAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByDailyAuto", gModuleName)
         Finally
             l_dTravellersCheque = Nothing
         End Try
@@ -302,7 +302,7 @@ Public Class bTravellersCheque
             InsertUpdateRecord = l_dTravellersCheque.InsertUpdateRecord(rsMain)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             l_dTravellersCheque = Nothing
         End Try

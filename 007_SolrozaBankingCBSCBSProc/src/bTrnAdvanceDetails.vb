@@ -123,7 +123,7 @@ Public Class bTrnAdvanceDetails
                 SilentPenal = IIf(IsDBNull(.Rows(0)("SilentPenal")) = True, 0, .Rows(0)("SilentPenal"))
             End With
 		Catch ex As Exception
-			Throw VSTLError(ex, "FillProperties", g_modName)
+			Throw LANVOVEXError(ex, "FillProperties", g_modName)
 		End Try
 	End Sub
 
@@ -143,7 +143,7 @@ Public Class bTrnAdvanceDetails
                 .Rows(0)("SilentPenal") = IIf(SilentPenal = 0, DBNull.Value, SilentPenal)
             End With
 		Catch ex As Exception
-			Throw VSTLError(ex, "FillRs", g_modName)
+			Throw LANVOVEXError(ex, "FillRs", g_modName)
 		End Try
 	End Sub
 
@@ -162,7 +162,7 @@ Public Class bTrnAdvanceDetails
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             objDtrnAdvance = Nothing
         End Try
@@ -192,7 +192,7 @@ Public Class bTrnAdvanceDetails
 			objDtrnAdvance = Nothing
 			Return blnReturn
 		Catch ex As Exception
-			Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+			Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
 		Finally
 			objDtrnAdvance = Nothing
 		End Try
@@ -217,7 +217,7 @@ Public Class bTrnAdvanceDetails
 				Return CDec(0)
 			End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetLateInt", g_modName)
+			Throw LANVOVEXError(ex, "GetLateInt", g_modName)
 		Finally
 			objDTrnAdvance = Nothing
 		End Try
@@ -404,7 +404,7 @@ Public Class bTrnAdvanceDetails
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Silent_Interest_Vouchers", g_modName)
+            Throw LANVOVEXError(ex, "Silent_Interest_Vouchers", g_modName)
         Finally
             objDailyTrn = Nothing
             rsAcTypeBr = Nothing
@@ -508,7 +508,7 @@ Public Class bTrnAdvanceDetails
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateGLPLVoucherForSilent", g_modName)
+            Throw LANVOVEXError(ex, "GenerateGLPLVoucherForSilent", g_modName)
         Finally
             objGlPl = Nothing
         End Try

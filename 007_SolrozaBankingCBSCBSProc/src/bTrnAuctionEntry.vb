@@ -323,7 +323,7 @@ Public Class bTrnAuctionEntry
 			End With
 		Catch ex As Exception
 			'Error in Filling Data from Properties Variables in Recordset.
-			Throw VSTLError(ex, "FillRs", g_modName)
+			Throw LANVOVEXError(ex, "FillRs", g_modName)
 		End Try
 	End Sub
 	
@@ -344,7 +344,7 @@ Public Class bTrnAuctionEntry
 				Exit Function
 			End If
 		Catch ex As Exception
-               Throw VSTLError(ex, "GetRecord", g_modName)
+               Throw LANVOVEXError(ex, "GetRecord", g_modName)
            Finally
                obj = Nothing
 		End Try
@@ -375,7 +375,7 @@ Public Class bTrnAuctionEntry
 			Return rtnVal
 		Catch ex As Exception
 			'Error in Updating Data.
-			Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+			Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
            Finally
                obj = Nothing
 		End Try
@@ -389,7 +389,7 @@ Public Class bTrnAuctionEntry
 			obj = Nothing
 		Catch ex As Exception
 			'Error in Getting Auto.
-			Throw VSTLError(ex, "GetAutoNo", g_modName)
+			Throw LANVOVEXError(ex, "GetAutoNo", g_modName)
            Finally
                obj = Nothing
            End Try
@@ -402,7 +402,7 @@ Public Class bTrnAuctionEntry
 			GetList = obj.GetList(pBranchCode)
 			obj = Nothing
 		Catch ex As Exception
-			Throw VSTLError(ex, "GetList", g_modName)
+			Throw LANVOVEXError(ex, "GetList", g_modName)
            Finally
                obj = Nothing
            End Try
@@ -418,7 +418,7 @@ Public Class bTrnAuctionEntry
                GetUnAuthorisedList = obj.GetUnAuthorisedList(pBranchCode, pSpr)
                obj = Nothing
            Catch ex As Exception
-               Throw VSTLError(ex, "GetUnAuthorisedList", g_modName)
+               Throw LANVOVEXError(ex, "GetUnAuthorisedList", g_modName)
            Finally
                obj = Nothing
            End Try
@@ -431,7 +431,7 @@ Public Class bTrnAuctionEntry
 			checkIfUnAuthoRecExist = obj.checkIfUnAuthoRecExist(pAuctionNum, pBranchCode)
 			obj = Nothing
 		Catch ex As Exception
-			Throw VSTLError(ex, "checkIfUnAuthoRecExist", g_modName)
+			Throw LANVOVEXError(ex, "checkIfUnAuthoRecExist", g_modName)
            Finally
                obj = Nothing
            End Try
@@ -446,7 +446,7 @@ Public Class bTrnAuctionEntry
 			obj = Nothing
 		Catch ex As Exception
 			'Error in Getting Bid Form Number
-			Throw VSTLError(ex, "CheckBidFormNumber", g_modName)
+			Throw LANVOVEXError(ex, "CheckBidFormNumber", g_modName)
            Finally
                obj = Nothing
            End Try
@@ -464,7 +464,7 @@ Public Class bTrnAuctionEntry
 			obj = Nothing
 		Catch ex As Exception
 			'Error in Getting Bid Form Number
-			Throw VSTLError(ex, "CheckBidFormNumber", g_modName)
+			Throw LANVOVEXError(ex, "CheckBidFormNumber", g_modName)
            Finally
                obj = Nothing
            End Try
@@ -477,7 +477,7 @@ Public Class bTrnAuctionEntry
 			obj = New dTrnAuctionEntry
 			UpdateNullSelectedAmount = obj.UpdateNullSelectedAmount(pAuctionNum, pBranchCode)
 		Catch ex As Exception
-			Throw VSTLError(ex, "UpdateNullSelectedAmount", g_modName)
+			Throw LANVOVEXError(ex, "UpdateNullSelectedAmount", g_modName)
            Finally
                obj = Nothing
            End Try
@@ -485,7 +485,7 @@ Public Class bTrnAuctionEntry
 	
 	''' <summary>
 	''' Business failures return False with strError set to a resource message ending in "|".
-	''' Exceptions are wrapped by VSTLError and rethrown instead.
+	''' Exceptions are wrapped by LANVOVEXError and rethrown instead.
 	''' </summary>
 	Public Function Pass(ByVal pCode As Integer, ByVal pLicNum As String, ByRef pSpr As Short, ByVal pBranchCode As Integer) As Boolean
 		Try
@@ -516,7 +516,7 @@ Public Class bTrnAuctionEntry
 				strError = GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0111") & "|"
 			End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "Pass", g_modName)
+			Throw LANVOVEXError(ex, "Pass", g_modName)
 		End Try
 	End Function
 	
@@ -543,7 +543,7 @@ Public Class bTrnAuctionEntry
 				strError = GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0111") & "|"
 			End If
 		Catch ex As Exception
-			Throw VSTLError(ex, "Reject", g_modName)
+			Throw LANVOVEXError(ex, "Reject", g_modName)
 		End Try
 	End Function
 	
@@ -558,7 +558,7 @@ Public Class bTrnAuctionEntry
                obj = New dTrnAuctionEntry
 			rtnValue = obj.IsSettlementPendingForLicenceNo(pLicenceNo, dtSettlement)
 		Catch ex As Exception
-			Throw VSTLError(ex, "IsSettlementPendingForLicenceNo", g_modName)
+			Throw LANVOVEXError(ex, "IsSettlementPendingForLicenceNo", g_modName)
 		End Try
            Return rtnValue
 	End Function

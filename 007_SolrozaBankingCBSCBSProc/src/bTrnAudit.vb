@@ -10,7 +10,7 @@ Imports Solroza.Banking.CBS.Enums
 Public Class bTrnAudit : Inherits BusinessCommon
 #Region " Constants "
     ''' <summary>
-    ''' Passed to VSTLError so that errors raised here name this class.
+    ''' Passed to LANVOVEXError so that errors raised here name this class.
     ''' </summary>
     Private Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bTrnAudit"
 #End Region
@@ -318,7 +318,7 @@ Public Class bTrnAudit : Inherits BusinessCommon
             End If
             db = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -338,7 +338,7 @@ Public Class bTrnAudit : Inherits BusinessCommon
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForReversal", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordForReversal", g_modName)
         Finally
             db = Nothing
         End Try
@@ -359,7 +359,7 @@ Public Class bTrnAudit : Inherits BusinessCommon
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForReversal", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordForReversal", g_modName)
         Finally
             db = Nothing
         End Try
@@ -394,7 +394,7 @@ Public Class bTrnAudit : Inherits BusinessCommon
             ' made to the row shows in the properties.
             Call FillProperties()
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -414,7 +414,7 @@ Public Class bTrnAudit : Inherits BusinessCommon
             End If
             db = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 

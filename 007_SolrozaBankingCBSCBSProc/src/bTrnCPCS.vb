@@ -105,7 +105,7 @@ Public Class bTrnCPCS
 			FillProperties(rsMain.Rows(0))
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "FillProperties", gModuleName)
+			Throw LANVOVEXError(ex, "FillProperties", gModuleName)
 		End Try
 		
 	End Sub
@@ -128,7 +128,7 @@ Public Class bTrnCPCS
 			mvarTrnDate = GetDateFromDB(dr.Item("TrnDate"))
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "FillProperties", gModuleName)
+			Throw LANVOVEXError(ex, "FillProperties", gModuleName)
 		End Try
 		
 	End Sub
@@ -142,7 +142,7 @@ Public Class bTrnCPCS
 			FillRs(rsMain.Rows(0))
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "FillRs", gModuleName)
+			Throw LANVOVEXError(ex, "FillRs", gModuleName)
 		End Try
 		
 	End Sub
@@ -163,7 +163,7 @@ Public Class bTrnCPCS
 			dr.Item("TrnDate") = GetDateForDB(mvarTrnDate)
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "FillRs", gModuleName)
+			Throw LANVOVEXError(ex, "FillRs", gModuleName)
 		End Try
 		
 	End Sub
@@ -184,7 +184,7 @@ Public Class bTrnCPCS
             FillProperties()
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -200,7 +200,7 @@ Public Class bTrnCPCS
             FillProperties()
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 	
@@ -224,7 +224,7 @@ Public Class bTrnCPCS
 			InsertUpdateRecord = objData.InsertUpdateRecord(rsMain)
 			
 		Catch ex As Exception
-			Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+			Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 		Finally
 		End Try
 		

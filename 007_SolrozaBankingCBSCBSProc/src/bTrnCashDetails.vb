@@ -237,7 +237,7 @@ Public Class bTrnCashDetails
             C1 = CType(IIf(IsDBNull(rsMain.Rows(0)("C1")), 0, rsMain.Rows(0)("C1")), Integer)
             Coins = CType(IIf(IsDBNull(rsMain.Rows(0)("Coins")), 0, rsMain.Rows(0)("Coins")), Integer)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -270,7 +270,7 @@ Public Class bTrnCashDetails
             dr("C1") = IIf(C1 = 0, DBNull.Value, C1)
             dr("Coins") = IIf(Coins = 0, DBNull.Value, Coins)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -290,7 +290,7 @@ Public Class bTrnCashDetails
             Else : GetRecord = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             oData = Nothing
         End Try
@@ -320,7 +320,7 @@ Public Class bTrnCashDetails
             FillRs()
             InsertUpdateRecord = oData.InsertUpdateRecord(rsMain)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             oData = Nothing
         End Try
@@ -349,7 +349,7 @@ Public Class bTrnCashDetails
             Return ReturnValue
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByTokenId", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordByTokenId", g_modName)
         Finally
             oData = Nothing
         End Try

@@ -454,9 +454,9 @@ Public Class bTrnCashInTransit
             End If
             BrnDB = Nothing
         Catch ex As Exception
-            ' VSTLError receives the method name and g_modName, so the rethrown error names where
+            ' LANVOVEXError receives the method name and g_modName, so the rethrown error names where
             ' it came from.
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -493,7 +493,7 @@ Public Class bTrnCashInTransit
             ' example, a blank Particulars comes back as "" after being stored as NULL.
             If InsertUpdateRecord Then FillProperties()
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -506,7 +506,7 @@ Public Class bTrnCashInTransit
         Try
             Return BrnDB.GetListForRecdMarkingByBranch(pAcno, pRemBranchCode, pTrnDate, pCurrencyCode, pInd, pSendToGateway, pTrnAmount)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForRecdMarkingByBranch", g_modName)
+            Throw LANVOVEXError(ex, "GetListForRecdMarkingByBranch", g_modName)
         End Try
     End Function
 
@@ -521,7 +521,7 @@ Public Class bTrnCashInTransit
             UpdateGatewayStatus = BrnDB.UpdateGatewayStatus(pInd, pAutoNo, pTrnDate, pBranchCode, pCancelAuto, pCancelDate, pUpdateStatus)
             BrnDB = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateGatewayStatus", g_modName)
+            Throw LANVOVEXError(ex, "UpdateGatewayStatus", g_modName)
         End Try
     End Function
 
@@ -535,7 +535,7 @@ Public Class bTrnCashInTransit
             Dim BrnDB As New dTrnCashInTransit
             Return BrnDB.GetListToCancellEntries(pInd, pBranchCode, pAcno, pAmount, pTrnDate, pCrDr, pSendToGateway)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToCancellEntries", g_modName)
+            Throw LANVOVEXError(ex, "GetListToCancellEntries", g_modName)
         End Try
     End Function
 
@@ -582,7 +582,7 @@ Public Class bTrnCashInTransit
             End If
             BrnDB = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByCashierAuto", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordByCashierAuto", g_modName)
         End Try
     End Function
 End Class

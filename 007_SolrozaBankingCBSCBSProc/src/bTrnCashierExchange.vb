@@ -179,14 +179,14 @@ Partial Public Class bTrnCashierExchange
             End If
             FillProperties(rsMain.Rows(0))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
 
     End Sub
 
     ''' <summary>
     ''' Numeric, date and currency columns are converted directly. A NULL in Auto, CashierAuto,
-    ''' TrnDate, BranchCode, CurrencyCode or Amount therefore raises an error wrapped by VSTLError.
+    ''' TrnDate, BranchCode, CurrencyCode or Amount therefore raises an error wrapped by LANVOVEXError.
     ''' Text columns use ToString, which turns NULL into an empty string. Opr is the only numeric
     ''' column read with a NULL check.
     ''' </summary>
@@ -216,7 +216,7 @@ Partial Public Class bTrnCashierExchange
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -232,7 +232,7 @@ Partial Public Class bTrnCashierExchange
 
             FillRs(rsMain.Rows(0))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -303,7 +303,7 @@ Partial Public Class bTrnCashierExchange
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -324,7 +324,7 @@ Partial Public Class bTrnCashierExchange
             FillProperties()
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             oData = Nothing
         End Try
@@ -349,7 +349,7 @@ Partial Public Class bTrnCashierExchange
             FillProperties()
             GetRecord = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             oData = Nothing
         End Try
@@ -377,7 +377,7 @@ Partial Public Class bTrnCashierExchange
                 FillProperties()
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             oData = Nothing
         End Try
@@ -419,7 +419,7 @@ Partial Public Class bTrnCashierExchange
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         End Try
 
         Return blnReturnValue

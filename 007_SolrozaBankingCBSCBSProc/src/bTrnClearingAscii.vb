@@ -328,7 +328,7 @@ Public Class bTrnClearingAscii
             mvarCurrencyRate = IIf(IsDBNull(rsMain.Rows(0).Item("CurrencyRate").Value), 0, rsMain.Rows(0).Item("CurrencyRate").Value)
             mvarCurrencyAmount = IIf(IsDBNull(rsMain.Rows(0).Item("CurrencyAmount").Value), 0, rsMain.Rows(0).Item("CurrencyAmount").Value)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -364,7 +364,7 @@ Public Class bTrnClearingAscii
             dr.Item("CurrencyRate").Value = mvarCurrencyRate
             dr.Item("CurrencyAmount").Value = mvarCurrencyAmount
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -380,7 +380,7 @@ Public Class bTrnClearingAscii
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             MydTrnScroller = Nothing
         End Try
@@ -408,7 +408,7 @@ Public Class bTrnClearingAscii
             End If
             InsertUpdateRecord = ReturnStatus
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             MydTrnScroller = Nothing
         End Try
@@ -423,7 +423,7 @@ Public Class bTrnClearingAscii
             MydTrnScroller = New dTrnClearingAscii
             GetNextBatchId = MydTrnScroller.GetNextBatchId(lgBranchId)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextBatchId", g_modName)
+            Throw LANVOVEXError(ex, "GetNextBatchId", g_modName)
         Finally
             MydTrnScroller = Nothing
         End Try
@@ -472,7 +472,7 @@ Public Class bTrnClearingAscii
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
         Finally
             MybClearingTransactions = Nothing
             mybAccounts = Nothing
@@ -558,7 +558,7 @@ Public Class bTrnClearingAscii
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "PassReject", g_modName)
+            Throw LANVOVEXError(ex, "PassReject", g_modName)
         Finally
             rsValidList = Nothing
             MydTrnClearingAscii = Nothing
@@ -579,7 +579,7 @@ Public Class bTrnClearingAscii
                 GetValidListByBatchId = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetValidListByBatchId", g_modName)
+            Throw LANVOVEXError(ex, "GetValidListByBatchId", g_modName)
         Finally
             MydTrnScroller = Nothing
             rsRecord = Nothing
@@ -599,7 +599,7 @@ Public Class bTrnClearingAscii
                 GetInValidListByBatchId = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetInValidListByBatchId", g_modName)
+            Throw LANVOVEXError(ex, "GetInValidListByBatchId", g_modName)
         Finally
             MydTrnScroller = Nothing
             rsRecord = Nothing
@@ -619,7 +619,7 @@ Public Class bTrnClearingAscii
                 GetListForAuthorisation = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthorisation", g_modName)
+            Throw LANVOVEXError(ex, "GetListForAuthorisation", g_modName)
         Finally
             MydTrnScroller = Nothing
             rsRecord = Nothing

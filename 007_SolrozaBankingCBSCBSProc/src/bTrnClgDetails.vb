@@ -179,7 +179,7 @@ Public Class bTrnClgDetails : Inherits Solroza.Banking.CBS.CBSProc.BusinessCommo
             LocalHome = IIf(IsDBNull(rsMain.Rows(0)("LocalHome")), 0, rsMain.Rows(0)("LocalHome"))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
 
     End Sub
@@ -211,7 +211,7 @@ Public Class bTrnClgDetails : Inherits Solroza.Banking.CBS.CBSProc.BusinessCommo
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
 
     End Sub
@@ -236,7 +236,7 @@ Public Class bTrnClgDetails : Inherits Solroza.Banking.CBS.CBSProc.BusinessCommo
             GetRecord = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             myData = Nothing
         End Try
@@ -261,7 +261,7 @@ Public Class bTrnClgDetails : Inherits Solroza.Banking.CBS.CBSProc.BusinessCommo
             ' Returns whatever the data layer reports for the save.
             InsertUpdateRecord = myData.InsertUpdateRecord(rsMain)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             myData = Nothing
         End Try

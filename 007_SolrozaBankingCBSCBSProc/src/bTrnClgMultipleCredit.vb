@@ -209,7 +209,7 @@ Public Class bTrnClgMultipleCredit
             ValueAuto = IIf(IsDbNull(rsMain.Rows(0).Item("ValueAuto")) = True, 0, rsMain.Rows(0).Item("ValueAuto"))
             ValueDate = rsMain.Rows(0).Item("ValueDate")
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
 
         End Try
 		
@@ -261,7 +261,7 @@ Public Class bTrnClgMultipleCredit
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
 		Finally
             objData = Nothing
 		End Try
@@ -287,7 +287,7 @@ Public Class bTrnClgMultipleCredit
             FillRs()
             InsertUpdateRecord = objData.InsertUpdateRecord(rsMain)
             If InsertUpdateRecord = False Then
-                ' A failed save is raised as an error, so callers get an exception from VSTLError
+                ' A failed save is raised as an error, so callers get an exception from LANVOVEXError
                 ' rather than False.
                 Err.Raise(vbObjectError, g_modName, "Data Update Failed")
             Else
@@ -295,7 +295,7 @@ Public Class bTrnClgMultipleCredit
                 CreditID = rsMain.Rows(0).Item("CreditID")
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
 		Finally
             objData = Nothing
 		End Try
@@ -322,7 +322,7 @@ Public Class bTrnClgMultipleCredit
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
         Finally
 		End Try
 		
@@ -365,7 +365,7 @@ Public Class bTrnClgMultipleCredit
             End With
 
         Catch ex As Exception
-			Throw VSTLError(ex, "IsValidAccount", g_modName)
+			Throw LANVOVEXError(ex, "IsValidAccount", g_modName)
 		Finally
             objAccount = Nothing
 		End Try

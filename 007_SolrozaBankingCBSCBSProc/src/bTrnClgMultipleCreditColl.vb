@@ -45,7 +45,7 @@ Public Class bTrnClgMultipleCreditColl
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Item", g_modName)
+            Throw LANVOVEXError(ex, "Item", g_modName)
 		Finally
 		End Try
 		
@@ -58,7 +58,7 @@ Public Class bTrnClgMultipleCreditColl
             Delete = True
 
         Catch ex As Exception
-			Throw VSTLError(ex, "Delete", g_modName)
+			Throw LANVOVEXError(ex, "Delete", g_modName)
 		Finally
 		End Try
 		
@@ -79,7 +79,7 @@ Public Class bTrnClgMultipleCreditColl
             mcolTrnMultipleCr.Add(objTrnClgMultipleCr, intIndex)
             Add = True
         Catch ex As Exception
-            Throw VSTLError(ex, "Add", g_modName)
+            Throw LANVOVEXError(ex, "Add", g_modName)
         Finally
         End Try
     End Function
@@ -108,7 +108,7 @@ Public Class bTrnClgMultipleCreditColl
                 Next
             End If
         Catch ex As Exception
-			Throw VSTLError(ex, "RemoveContents", g_modName)
+			Throw LANVOVEXError(ex, "RemoveContents", g_modName)
 		Finally
 		End Try
 		
@@ -132,7 +132,7 @@ Public Class bTrnClgMultipleCreditColl
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecords", g_modName)
+            Throw LANVOVEXError(ex, "GetRecords", g_modName)
         Finally
             objData = Nothing
         End Try
@@ -164,7 +164,7 @@ Public Class bTrnClgMultipleCreditColl
                 End If
             Next
         Catch ex As Exception
-            Throw VSTLError(ex, "FillCollection", g_modName)
+            Throw LANVOVEXError(ex, "FillCollection", g_modName)
         Finally
         End Try
 

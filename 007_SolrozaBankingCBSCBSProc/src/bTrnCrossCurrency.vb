@@ -261,7 +261,7 @@ Partial Public Class bTrnCrossCurrency
 
             Call FillProperties(rsMain.Rows(0))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -270,7 +270,7 @@ Partial Public Class bTrnCrossCurrency
             If IsNothing(dr) Then Exit Sub
 
             ' Columns before AdjRate are read without DBNull checks. A null in any of them fails
-            ' the conversion and is rethrown through VSTLError.
+            ' the conversion and is rethrown through LANVOVEXError.
             DailyAuto = dr.Item("DailyAuto")
             TrnDate = CDate(dr.Item("TrnDate"))
             BranchCode = dr.Item("BranchCode")
@@ -327,7 +327,7 @@ Partial Public Class bTrnCrossCurrency
                 OrigAmount = dr.Item("OrigAmount")
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -338,7 +338,7 @@ Partial Public Class bTrnCrossCurrency
 
             Call FillRs(rsMain.Rows(0))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -402,7 +402,7 @@ Partial Public Class bTrnCrossCurrency
             dr.Item("OrigSellingRate") = OrigSellingRate
             dr.Item("OrigAmount") = OrigAmount
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -429,7 +429,7 @@ Partial Public Class bTrnCrossCurrency
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -495,7 +495,7 @@ Partial Public Class bTrnCrossCurrency
 
             Return blnResult
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         End Try
     End Function
 
@@ -524,7 +524,7 @@ Partial Public Class bTrnCrossCurrency
                 Return .InsertUpdateRecord(rsMain)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -540,7 +540,7 @@ Partial Public Class bTrnCrossCurrency
                 blnResult = (New dTrnCrossCurrency).RejectEntry(BranchID, CDate(TrnDate), AutoNo)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "RejectEntry", gModuleName)
+            Throw LANVOVEXError(ex, "RejectEntry", gModuleName)
         End Try
 
         Return blnResult
@@ -558,7 +558,7 @@ Partial Public Class bTrnCrossCurrency
                 blnResult = (New dTrnCrossCurrency).RejectTransferBatch(TrnDate, ScrollID)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "RejectTransferBatch", gModuleName)
+            Throw LANVOVEXError(ex, "RejectTransferBatch", gModuleName)
         End Try
 
         Return blnResult

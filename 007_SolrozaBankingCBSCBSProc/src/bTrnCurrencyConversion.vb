@@ -11,7 +11,7 @@ Public Class bTrnCurrencyConversion
 
 
     ''' <summary>
-    ''' Module name passed to VSTLError so wrapped exceptions show which class raised them.
+    ''' Module name passed to LANVOVEXError so wrapped exceptions show which class raised them.
     ''' </summary>
     Private Const g_modName As String = "bTrnCurrencyConversion"
 
@@ -475,7 +475,7 @@ Public Class bTrnCurrencyConversion
             End If
             db = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -494,7 +494,7 @@ Public Class bTrnCurrencyConversion
             End If
             db = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -512,7 +512,7 @@ Public Class bTrnCurrencyConversion
             End If
             db = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -547,7 +547,7 @@ Public Class bTrnCurrencyConversion
                 FillProperties()
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -560,7 +560,7 @@ Public Class bTrnCurrencyConversion
         Try
             UpdatePaymentStatus_Done = db.UpdatePaymentStatus_Done(pBranchCode, pAutoNo, pTrnDate, pPaymentCashierAuto)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdatePaymentStatus_Done", g_modName)
+            Throw LANVOVEXError(ex, "UpdatePaymentStatus_Done", g_modName)
         End Try
     End Function
 
@@ -573,7 +573,7 @@ Public Class bTrnCurrencyConversion
         Try
             UpdatePaymentStatus_Revers = db.UpdatePaymentStatus_Revers(pBranchCode, pTrnDate, pPaymentCashierAuto)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdatePaymentStatus_Revers", g_modName)
+            Throw LANVOVEXError(ex, "UpdatePaymentStatus_Revers", g_modName)
         End Try
     End Function
 
@@ -585,7 +585,7 @@ Public Class bTrnCurrencyConversion
         Try
             GetListForPayment = db.GetListForPayment(pBranchCode, pCurrencyCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForPayment", g_modName)
+            Throw LANVOVEXError(ex, "GetListForPayment", g_modName)
         End Try
     End Function
     'Whenever auction is settled.Updates the currency conversion table with  selected auction header info and amout
@@ -594,7 +594,7 @@ Public Class bTrnCurrencyConversion
         Try
             UpdateauctionSettlement = db.UpdateauctionSettlement(intAuctionAuto, dtAuctiondate, intAuctionNumber, decSettleAmt, bytSetlleType)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateauctionSettlement", g_modName)
+            Throw LANVOVEXError(ex, "UpdateauctionSettlement", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -606,7 +606,7 @@ Public Class bTrnCurrencyConversion
         Try
             UpdateauctionSettlementPass = db.UpdateauctionSettlementforPass(intAuctionAuto, dtAuctiondate, intAuctionNumber, decSettleAmt, bytSetlleType)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateauctionSettlementPass ", g_modName)
+            Throw LANVOVEXError(ex, "UpdateauctionSettlementPass ", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -618,7 +618,7 @@ Public Class bTrnCurrencyConversion
         Try
             UpdateauctionSettlementforReject = db.UpdateauctionSettlementforReject(intAuctionAuto, dtAuctiondate, intAuctionNumber, decSettleAmt, bytSetlleType)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateauctionSettlementforReject", g_modName)
+            Throw LANVOVEXError(ex, "UpdateauctionSettlementforReject", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -630,7 +630,7 @@ Public Class bTrnCurrencyConversion
         Try
             UpdateauctionSettlementforDirectPass = db.UpdateauctionSettlementforDirectPass(intAuctionAuto, dtAuctiondate, intAuctionNumber, decSettleAmt, bytSetlleType)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateauctionSettlementforDirectPass", g_modName)
+            Throw LANVOVEXError(ex, "UpdateauctionSettlementforDirectPass", g_modName)
         End Try
     End Function
 

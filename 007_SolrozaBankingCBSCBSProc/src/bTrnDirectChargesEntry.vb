@@ -168,7 +168,7 @@ Public Class bTrnDirectChargesEntry : Inherits BusinessCommon
             If rsMain.Rows.Count = 0 Then Exit Sub
             FillProperties(rsMain.Rows(0))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
 
         End Try
 
@@ -180,7 +180,7 @@ Public Class bTrnDirectChargesEntry : Inherits BusinessCommon
             If IsNothing(dr) Then Exit Sub
 
             ' Under Option Strict Off these are late-bound conversions, so a DBNull in any column
-            ' throws and is rethrown through VSTLError.
+            ' throws and is rethrown through LANVOVEXError.
             mvarAuto = dr.Item("Auto")
             mvarAcNo = dr.Item("AcNo")
             mvarDailyAuto = dr.Item("DailyAuto")
@@ -199,7 +199,7 @@ Public Class bTrnDirectChargesEntry : Inherits BusinessCommon
             mvarSubCode = dr.Item("SubCode")
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
 
         End Try
 
@@ -214,7 +214,7 @@ Public Class bTrnDirectChargesEntry : Inherits BusinessCommon
             FillRs(rsMain.Rows(0))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
 
         End Try
 
@@ -243,7 +243,7 @@ Public Class bTrnDirectChargesEntry : Inherits BusinessCommon
             dr.Item("ActionCode") = ActionCode
             dr.Item("SubCode") = Subcode
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
 
         End Try
 
@@ -272,7 +272,7 @@ Public Class bTrnDirectChargesEntry : Inherits BusinessCommon
             bAns = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
 
         End Try
 
@@ -304,7 +304,7 @@ Public Class bTrnDirectChargesEntry : Inherits BusinessCommon
             bAns = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
 
         End Try
 
@@ -336,7 +336,7 @@ Public Class bTrnDirectChargesEntry : Inherits BusinessCommon
             Return objData.InsertUpdateRecord(rsMain)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 

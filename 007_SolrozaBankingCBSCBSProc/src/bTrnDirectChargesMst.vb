@@ -106,14 +106,14 @@ Public Class bTrnDirectChargesMst : Inherits BusinessCommon
 
             FillProperties(rsMain.Rows(0))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
 
         End Try
 
     End Sub
     ''' <summary>
     ''' A DBNull in any column throws under these late-bound conversions, and the error is rethrown
-    ''' through VSTLError.
+    ''' through LANVOVEXError.
     ''' </summary>
     Private Sub FillProperties(ByVal dr As DataRow)
 
@@ -131,7 +131,7 @@ Public Class bTrnDirectChargesMst : Inherits BusinessCommon
             mvarStatus = CInt(dr.Item("Status"))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
 
         End Try
 
@@ -150,7 +150,7 @@ Public Class bTrnDirectChargesMst : Inherits BusinessCommon
             FillRs(rsMain.Rows(0))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
 
         End Try
 
@@ -173,7 +173,7 @@ Public Class bTrnDirectChargesMst : Inherits BusinessCommon
             dr.Item("Status") = mvarStatus
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
 
         End Try
 
@@ -209,7 +209,7 @@ Public Class bTrnDirectChargesMst : Inherits BusinessCommon
             bAns = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
 
         End Try
 
@@ -230,7 +230,7 @@ Public Class bTrnDirectChargesMst : Inherits BusinessCommon
             GetList = o.GetList
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -244,7 +244,7 @@ Public Class bTrnDirectChargesMst : Inherits BusinessCommon
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAccountNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetAccountNo", gModuleName)
         End Try
 
     End Function
@@ -255,7 +255,7 @@ Public Class bTrnDirectChargesMst : Inherits BusinessCommon
             Dim o As New CBSData.dTrnDirectChargesMst
             GetChargesNo = o.GetChargesNo(iAuto)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAccountNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetAccountNo", gModuleName)
         End Try
 
 
@@ -283,7 +283,7 @@ Public Class bTrnDirectChargesMst : Inherits BusinessCommon
             Return objData.InsertUpdateRecord(rsMain)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 

@@ -96,9 +96,9 @@ Partial Public Class bTrnFixedDeposit
             ' The column name must match the stored spelling exactly, or the lookup throws.
             mvarInsterstSlabs = IIf(IsDBNull(rsMain.Rows(0)("InsterstSlabs")), "", rsMain.Rows(0)("InsterstSlabs"))
         Catch ex As Exception
-            ' Rethrows through VSTLError with the method and module name, so callers never see the
+            ' Rethrows through LANVOVEXError with the method and module name, so callers never see the
             ' raw exception.
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 

@@ -128,9 +128,9 @@ Partial Public Class bTrnFixedDeposit
             End If
          End If
       Catch ex As Exception
-         ' Every failure is wrapped by VSTLError and rethrown, so callers get an exception rather
+         ' Every failure is wrapped by LANVOVEXError and rethrown, so callers get an exception rather
          ' than False.
-         Throw VSTLError(ex, "GetRecord", g_modName)
+         Throw LANVOVEXError(ex, "GetRecord", g_modName)
       Finally
          objTrnFixedDeposit = Nothing
       End Try
@@ -155,7 +155,7 @@ Partial Public Class bTrnFixedDeposit
             End If
          End If
       Catch ex As Exception
-         Throw VSTLError(ex, "GetRecordByAuto", g_modName)
+         Throw LANVOVEXError(ex, "GetRecordByAuto", g_modName)
       Finally
          objTrnFixedDeposit = Nothing
       End Try
@@ -177,7 +177,7 @@ Partial Public Class bTrnFixedDeposit
             GetRecordByAcNoDepNo = False
          End If
       Catch ex As Exception
-         Throw VSTLError(ex, "GetRecordByAcNoDepNo", g_modName)
+         Throw LANVOVEXError(ex, "GetRecordByAcNoDepNo", g_modName)
       Finally
          objTrnFixedDeposit = Nothing
       End Try
@@ -278,7 +278,7 @@ Partial Public Class bTrnFixedDeposit
          End If
          Return blnRecordFound
       Catch ex As Exception
-         Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+         Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
       Finally
          objTrnFixedDeposit = Nothing
       End Try
@@ -293,7 +293,7 @@ Partial Public Class bTrnFixedDeposit
          objTrnFixedDeposit = New CBSData.dTrnFixedDeposit
          GetUnAuthorisedExtensionList = objTrnFixedDeposit.GetUnAuthorisedExtensionList(pBranchCode, pSpr)
       Catch ex As Exception
-         Throw VSTLError(ex, "GetUnAuthorisedExtensionList", g_modName)
+         Throw LANVOVEXError(ex, "GetUnAuthorisedExtensionList", g_modName)
       Finally
          objTrnFixedDeposit = Nothing
       End Try
@@ -308,7 +308,7 @@ Partial Public Class bTrnFixedDeposit
          objTrnFixedDeposit = New CBSData.dTrnFixedDeposit
          GetUnAuthorisedDepDtList = objTrnFixedDeposit.GetUnAuthorisedDepDtList(pBranchCode, pSpr)
       Catch ex As Exception
-         Throw VSTLError(ex, "GetUnAuthorisedDepDtList", g_modName)
+         Throw LANVOVEXError(ex, "GetUnAuthorisedDepDtList", g_modName)
       Finally
          objTrnFixedDeposit = Nothing
       End Try
@@ -323,7 +323,7 @@ Partial Public Class bTrnFixedDeposit
          objTrnFixedDeposit = New CBSData.dTrnFixedDeposit
          GetUnAuthorisedConvList = objTrnFixedDeposit.GetUnAuthorisedConvList(pBranchCode, pSpr)
       Catch ex As Exception
-         Throw VSTLError(ex, "GetUnAuthorisedConvList", g_modName)
+         Throw LANVOVEXError(ex, "GetUnAuthorisedConvList", g_modName)
       Finally
          objTrnFixedDeposit = Nothing
       End Try
@@ -338,7 +338,7 @@ Partial Public Class bTrnFixedDeposit
          objTrnFixedDeposit = New CBSData.dTrnFixedDeposit
          GetUnAuthorisedAcNoChangeList = objTrnFixedDeposit.GetUnAuthorisedAcNoChangeList(pBranchCode, pSpr)
       Catch ex As Exception
-         Throw VSTLError(ex, "GetUnAuthorisedAcNoChangeList", g_modName)
+         Throw LANVOVEXError(ex, "GetUnAuthorisedAcNoChangeList", g_modName)
       Finally
          objTrnFixedDeposit = Nothing
       End Try

@@ -68,7 +68,7 @@ Partial Public Class bTrnFixedDeposit
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "PassRejectExtension", g_modName)
+            Throw LANVOVEXError(ex, "PassRejectExtension", g_modName)
         End Try
     End Function
 #End Region
@@ -111,7 +111,7 @@ Partial Public Class bTrnFixedDeposit
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "PassRejectAcNoChange", g_modName)
+            Throw LANVOVEXError(ex, "PassRejectAcNoChange", g_modName)
         End Try
     End Function
 
@@ -162,7 +162,7 @@ Partial Public Class bTrnFixedDeposit
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "PassRejectDueDateChange", g_modName)
+            Throw LANVOVEXError(ex, "PassRejectDueDateChange", g_modName)
         End Try
     End Function
 #End Region
@@ -200,7 +200,7 @@ Partial Public Class bTrnFixedDeposit
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateDetailsForDueDateChange", g_modName)
+            Throw LANVOVEXError(ex, "UpdateDetailsForDueDateChange", g_modName)
         End Try
     End Function
 
@@ -251,7 +251,7 @@ Partial Public Class bTrnFixedDeposit
             End With
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateDetailsInDeposit", g_modName)
+            Throw LANVOVEXError(ex, "UpdateDetailsInDeposit", g_modName)
         Finally
             cRunNumbers = Nothing
             cChangeHistory = Nothing
@@ -363,7 +363,7 @@ Partial Public Class bTrnFixedDeposit
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateDetailsInDepositForAcNoChange ", g_modName)
+            Throw LANVOVEXError(ex, "UpdateDetailsInDepositForAcNoChange ", g_modName)
         Finally
             ' rsData is set only in the HUF branch, so it may still be Nothing here.
             If (Not rsData Is Nothing) Then
@@ -457,7 +457,7 @@ Partial Public Class bTrnFixedDeposit
             End With
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetExtMaturityAmtnFDRt", g_modName)
+            Throw LANVOVEXError(ex, "GetExtMaturityAmtnFDRt", g_modName)
         Finally
             cDeposits = Nothing
             cFDInterestRate = Nothing

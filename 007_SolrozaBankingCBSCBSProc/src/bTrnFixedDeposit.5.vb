@@ -57,7 +57,7 @@ Partial Public Class bTrnFixedDeposit
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, conRoutine, g_modName)
+            Throw LANVOVEXError(ex, conRoutine, g_modName)
 
         Finally
 
@@ -168,7 +168,7 @@ Partial Public Class bTrnFixedDeposit
                 IsValidForRenewal = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, conRoutine, g_modName)
+            Throw LANVOVEXError(ex, conRoutine, g_modName)
         Finally
             objAccount = Nothing
             ObjDepRec = Nothing
@@ -333,7 +333,7 @@ Partial Public Class bTrnFixedDeposit
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, ConRoutine, g_modName)
+            Throw LANVOVEXError(ex, ConRoutine, g_modName)
 
         Finally
             objAcType = Nothing
@@ -365,7 +365,7 @@ Partial Public Class bTrnFixedDeposit
             GetUnAuthorisedFDIntReversal = obj.GetUnAuthorisedFDIntReversal(pBranchCode, pSpr)
 
         Catch ex As Exception
-            Throw (VSTLError(ex, conRoutine, g_modName))
+            Throw (LANVOVEXError(ex, conRoutine, g_modName))
 
         Finally
             obj = Nothing
@@ -425,7 +425,7 @@ Partial Public Class bTrnFixedDeposit
                 IsValidFDIntReversal = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, conRoutine, g_modName)
+            Throw LANVOVEXError(ex, conRoutine, g_modName)
 
         Finally
             dtParticulars = Nothing
@@ -471,7 +471,7 @@ Partial Public Class bTrnFixedDeposit
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, conRoutine, g_modName)
+            Throw LANVOVEXError(ex, conRoutine, g_modName)
 
         Finally
 
@@ -549,7 +549,7 @@ Partial Public Class bTrnFixedDeposit
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, conRoutine, g_modName)
+            Throw LANVOVEXError(ex, conRoutine, g_modName)
 
         Finally
             objAcType = Nothing
@@ -566,7 +566,7 @@ Partial Public Class bTrnFixedDeposit
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, conRoutine, g_modName)
+            Throw LANVOVEXError(ex, conRoutine, g_modName)
 
         Finally
 

@@ -83,7 +83,7 @@ Partial Public Class bTrnFixedDeposit
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidExtension", g_modName)
+            Throw LANVOVEXError(ex, "IsValidExtension", g_modName)
         Finally
             lAccount = Nothing
             ldTrnFDR = Nothing
@@ -224,7 +224,7 @@ Partial Public Class bTrnFixedDeposit
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidDepositDateChange", g_modName)
+            Throw LANVOVEXError(ex, "IsValidDepositDateChange", g_modName)
         Finally
             lAccountType = Nothing
             lAccount = Nothing
@@ -257,7 +257,7 @@ Partial Public Class bTrnFixedDeposit
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidDepositDateChange", g_modName)
+            Throw LANVOVEXError(ex, "IsValidDepositDateChange", g_modName)
         Finally
             lAccountType = Nothing
             lAccount = Nothing
@@ -275,7 +275,7 @@ Partial Public Class bTrnFixedDeposit
             Return ldTrnFD.GetUnAuthorisedRenewalList(pBranchCode, Nothing)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedRenewalList", g_modName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedRenewalList", g_modName)
         Finally
             ldTrnFD = Nothing
         End Try
@@ -288,7 +288,7 @@ Partial Public Class bTrnFixedDeposit
             Return ldTrnFD.GetUnAuthorisedRenewalList(pBranchCode, RetDatatable, pSpr)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedRenewalList", g_modName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedRenewalList", g_modName)
         Finally
             ldTrnFD = Nothing
         End Try
@@ -406,7 +406,7 @@ Partial Public Class bTrnFixedDeposit
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsRDInstValidForReversal ", g_modName)
+            Throw LANVOVEXError(ex, "IsRDInstValidForReversal ", g_modName)
         Finally
             lFromAccount = Nothing
             lToAccount = Nothing
@@ -425,7 +425,7 @@ Partial Public Class bTrnFixedDeposit
             ldTrnFD = New dTrnFixedDeposit
             Return ldTrnFD.GetUnAuthorisedRDReversal(pBranchCode, pSpr, 0)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedRDReversal", g_modName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedRDReversal", g_modName)
         Finally
             ldTrnFD = Nothing
         End Try
@@ -470,7 +470,7 @@ Partial Public Class bTrnFixedDeposit
 
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "PassRejectRDInstReversal", g_modName)
+            Throw LANVOVEXError(ex, "PassRejectRDInstReversal", g_modName)
         Finally
 
         End Try

@@ -166,7 +166,7 @@ AAA:                .BranchCode = BranchCode
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "PostVouchersForReversal", g_modName)
+            Throw LANVOVEXError(ex, "PostVouchersForReversal", g_modName)
         Finally
             'UPGRADE_NOTE: Object mDailyTransObj may not be destroyed until it is garbage collected. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6E35BFF6-CD74-4B09-9689-3E1A43DF8969"'
             mDailyTransObj = Nothing
@@ -236,7 +236,7 @@ AAA:                .BranchCode = BranchCode
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateDepositMasterDetails", g_modName)
+            Throw LANVOVEXError(ex, "UpdateDepositMasterDetails", g_modName)
         Finally
             mDailyTransObj = Nothing
             'UPGRADE_NOTE: Object mDepositMasterObj may not be destroyed until it is garbage collected. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6E35BFF6-CD74-4B09-9689-3E1A43DF8969"'
@@ -266,7 +266,7 @@ AAA:                .BranchCode = BranchCode
             End With
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateDepositMasterForRateChange ", g_modName)
+            Throw LANVOVEXError(ex, "UpdateDepositMasterForRateChange ", g_modName)
         Finally
             'UPGRADE_NOTE: Object mDailyTransObj may not be destroyed until it is garbage collected. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6E35BFF6-CD74-4B09-9689-3E1A43DF8969"'
             mDailyTransObj = Nothing
@@ -294,12 +294,12 @@ AAA:                .BranchCode = BranchCode
 
                     Try
                         ' The paid date rolls back to the last instalment before EffDate. A
-                        ' failed lookup is reported through VSTLError but not rethrown, so the
+                        ' failed lookup is reported through LANVOVEXError but not rethrown, so the
                         ' record is still saved with its old paid date.
                         mTempDate = GetPreviousInstPaidDate(Acno, DepositNumber, EffDate)
 
                     Catch ex As Exception
-                        Call VSTLError(ex, "Installment Date not update ", g_modName)
+                        Call LANVOVEXError(ex, "Installment Date not update ", g_modName)
                     End Try
 
                     ' mTempDate stays Nothing if the lookup failed or found nothing, and the
@@ -366,7 +366,7 @@ AAA:                .BranchCode = BranchCode
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateDepositDetailsOnReversal ", g_modName)
+            Throw LANVOVEXError(ex, "UpdateDepositDetailsOnReversal ", g_modName)
         Finally
         End Try
 
@@ -409,7 +409,7 @@ AAA:                .BranchCode = BranchCode
             End With
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateDepMstForFDIntRev ", g_modName)
+            Throw LANVOVEXError(ex, "UpdateDepMstForFDIntRev ", g_modName)
         Finally
         End Try
 
@@ -428,7 +428,7 @@ AAA:                .BranchCode = BranchCode
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPreviousInstPaidDate ", g_modName)
+            Throw LANVOVEXError(ex, "GetPreviousInstPaidDate ", g_modName)
         Finally
             mDailyTransObj = Nothing
         End Try
@@ -446,7 +446,7 @@ AAA:                .BranchCode = BranchCode
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextInstPaidDate ", g_modName)
+            Throw LANVOVEXError(ex, "GetNextInstPaidDate ", g_modName)
         Finally
             mDailyTransObj = Nothing
         End Try
@@ -460,7 +460,7 @@ AAA:                .BranchCode = BranchCode
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetIntPaidDetailsForAcNoDate", g_modName)
+            Throw LANVOVEXError(ex, "GetIntPaidDetailsForAcNoDate", g_modName)
         Finally
             dTrnFDObj = Nothing
         End Try

@@ -38,7 +38,7 @@ Partial Public Class bTrnFixedDeposit
             dttFDCurLedgerDtls = lobjDBTrnFixedDeposit.GetIntPaidDtlsForAcNoDt(TrnAmount, EffDate, ChequeNumber)
 
             ' An empty ledger result makes Rows(0) throw, and the Catch rethrows it through
-            ' VSTLError. The scroll id ties the later credit lookup to this exact ledger
+            ' LANVOVEXError. The scroll id ties the later credit lookup to this exact ledger
             ' entry.
             lScrollId = CType(dttFDCurLedgerDtls.Rows(0)("ScrollID"), Integer)
 
@@ -243,7 +243,7 @@ Partial Public Class bTrnFixedDeposit
         Catch ex As Exception
             ' Errors from this method are reported under the name
             ' GetIntPaidDetailsForAcNoDate.
-            Throw basGen.VSTLError(ex, "GetIntPaidDetailsForAcNoDate", g_modName)
+            Throw basGen.LANVOVEXError(ex, "GetIntPaidDetailsForAcNoDate", g_modName)
         Finally
             lObjDailyTransactions = Nothing
             lObjAccountType = Nothing
@@ -298,7 +298,7 @@ ByVal pOpr As Integer) As Boolean
             End With
             Exit Function
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "AddInPrintQueue ", g_modName)
+            Throw basGen.LANVOVEXError(ex, "AddInPrintQueue ", g_modName)
         Finally
             lobjFDReprint = Nothing
         End Try
@@ -326,7 +326,7 @@ ByVal pOpr As Integer) As Boolean
 
             Exit Function
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "isValidGeneral ", g_modName)
+            Throw basGen.LANVOVEXError(ex, "isValidGeneral ", g_modName)
         Finally
             lBrMaster = Nothing
         End Try
@@ -341,7 +341,7 @@ Bye:
             Return True
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "IsValidIntMatAcNoStr", g_modName)
+            Throw basGen.LANVOVEXError(ex, "IsValidIntMatAcNoStr", g_modName)
         Finally
         End Try
 Bye:
@@ -440,7 +440,7 @@ Bye:
             End If
             Exit Function
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "IsValidIntDistributionPct", g_modName)
+            Throw basGen.LANVOVEXError(ex, "IsValidIntDistributionPct", g_modName)
         Finally
             lobjBaccount = Nothing
         End Try
@@ -481,7 +481,7 @@ Bye:
                 End If
             End If
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "PassRejectFDRateChange", g_modName)
+            Throw basGen.LANVOVEXError(ex, "PassRejectFDRateChange", g_modName)
         Finally
         End Try
     End Function
@@ -499,7 +499,7 @@ Bye:
 
             Exit Function
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetUnAuthorisedFDRateChange", g_modName)
+            Throw basGen.LANVOVEXError(ex, "GetUnAuthorisedFDRateChange", g_modName)
         Finally
             lobjDTrnFixedDeposit = Nothing
         End Try

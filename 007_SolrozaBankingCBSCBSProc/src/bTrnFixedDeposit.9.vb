@@ -25,7 +25,7 @@ Partial Public Class bTrnFixedDeposit
 
         Try
 
-            ' Failures are thrown through VSTLError rather than reported as False.
+            ' Failures are thrown through LANVOVEXError rather than reported as False.
             GetRenewalMaturityAmount = True
 
             objFDInterestRate = New bFDInterestRate
@@ -110,7 +110,7 @@ Partial Public Class bTrnFixedDeposit
             NewFDMaturityAmount = mCurMaturityAmt
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRenewalMaturityAmount", g_modName)
+            Throw LANVOVEXError(ex, "GetRenewalMaturityAmount", g_modName)
         Finally
             objDepMst = Nothing
             objAccType = Nothing
@@ -145,7 +145,7 @@ Partial Public Class bTrnFixedDeposit
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateDepositMst", g_modName)
+            Throw LANVOVEXError(ex, "UpdateDepositMst", g_modName)
         End Try
 
     End Function
@@ -226,7 +226,7 @@ Partial Public Class bTrnFixedDeposit
             mDRow = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkLienForrenewal", g_modName)
+            Throw LANVOVEXError(ex, "MarkLienForrenewal", g_modName)
         End Try
     End Function
 
@@ -284,7 +284,7 @@ Partial Public Class bTrnFixedDeposit
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRenewTDBatchNumber", g_modName)
+            Throw LANVOVEXError(ex, "GetRenewTDBatchNumber", g_modName)
         Finally
             mCurDailyTrn = Nothing
         End Try

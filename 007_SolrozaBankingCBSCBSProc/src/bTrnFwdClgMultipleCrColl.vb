@@ -37,7 +37,7 @@ Public Class bTrnFwdClgMultipleCrColl
             End If
             Item = mcolTrnMultipleCr.Item((Index))
         Catch ex As Exception
-            Throw VSTLError(ex, "Item", g_modName)
+            Throw LANVOVEXError(ex, "Item", g_modName)
         End Try
 
     End Function
@@ -48,7 +48,7 @@ Public Class bTrnFwdClgMultipleCrColl
             mcolTrnMultipleCr.Remove(Index)
             Delete = True
         Catch ex As Exception
-            Throw VSTLError(ex, "Delete", g_modName)
+            Throw LANVOVEXError(ex, "Delete", g_modName)
         End Try
     End Function
 
@@ -67,7 +67,7 @@ Public Class bTrnFwdClgMultipleCrColl
             Add = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Add", g_modName)
+            Throw LANVOVEXError(ex, "Add", g_modName)
         End Try
     End Function
 
@@ -95,7 +95,7 @@ Public Class bTrnFwdClgMultipleCrColl
                 Next
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "RemoveContents", g_modName)
+            Throw LANVOVEXError(ex, "RemoveContents", g_modName)
         End Try
     End Sub
 
@@ -112,7 +112,7 @@ Public Class bTrnFwdClgMultipleCrColl
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecords", g_modName)
+            Throw LANVOVEXError(ex, "GetRecords", g_modName)
         Finally
             dTrnFwdClgMulCrList = Nothing
         End Try
@@ -142,7 +142,7 @@ Public Class bTrnFwdClgMultipleCrColl
                 End If
             Next intCount
         Catch ex As Exception
-            Throw VSTLError(ex, "FillCollection", g_modName)
+            Throw LANVOVEXError(ex, "FillCollection", g_modName)
         End Try
     End Sub
 End Class

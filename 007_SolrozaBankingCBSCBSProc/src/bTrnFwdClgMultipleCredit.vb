@@ -216,7 +216,7 @@ Public Class bTrnFwdClgMultipleCredit
             ValueAuto = IIf(IsDBNull(rsMain.Rows(0)("ValueAuto").Value), 0, rsMain.Rows(0)("ValueAuto").Value)
             ValueDate = IIf(IsDBNull(rsMain.Rows(0)("ValueDate").Value), System.DBNull.Value, rsMain.Rows(0)("ValueDate").Value)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -243,12 +243,12 @@ Public Class bTrnFwdClgMultipleCredit
             dr("ValueAuto").Value = IIf(ValueAuto = 0, System.DBNull.Value, ValueAuto)
             dr("ValueDate").Value = ValueDate
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
     ''' <summary>
-    ''' Returns True only when a row is found; exceptions are wrapped by VSTLError with the module
+    ''' Returns True only when a row is found; exceptions are wrapped by LANVOVEXError with the module
     ''' name.
     ''' </summary>
     Public Function GetRecord(ByVal lgAuto As Integer, ByVal vrTrnDate As Object, ByVal lgBranchId As Integer, ByVal intCrSrNo As Short) As Boolean
@@ -266,7 +266,7 @@ Public Class bTrnFwdClgMultipleCredit
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             dbTrnFwdClgMultipleCredit = Nothing
         End Try
@@ -299,7 +299,7 @@ Public Class bTrnFwdClgMultipleCredit
             If InsertUpdateRecord Then
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             dbTrnFwdClgMultipleCredit = Nothing
         End Try
@@ -330,7 +330,7 @@ Public Class bTrnFwdClgMultipleCredit
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
         End Try
     End Function
 
@@ -364,7 +364,7 @@ Public Class bTrnFwdClgMultipleCredit
                 End Select
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidAccount", g_modName)
+            Throw LANVOVEXError(ex, "IsValidAccount", g_modName)
         Finally
             dbAccounts = Nothing
         End Try

@@ -221,7 +221,7 @@ Public Class bTrnGovernment
             RegNumber = IIf(IsDBNull(rsMain.Rows(0).Item("RegNumber")) = True, "", rsMain.Rows(0).Item("RegNumber"))
             Location = IIf(IsDBNull(rsMain.Rows(0).Item("Location")) = True, "", rsMain.Rows(0).Item("Location"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -263,7 +263,7 @@ Public Class bTrnGovernment
             dr.Item("RegNumber") = IIf(mvarRegNumber = "", System.DBNull.Value, mvarRegNumber)
             dr.Item("Location") = IIf(mvarLocation = "", System.DBNull.Value, mvarLocation)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -284,7 +284,7 @@ Public Class bTrnGovernment
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             dTrnGovernment = Nothing
         End Try
@@ -316,7 +316,7 @@ Public Class bTrnGovernment
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             dTrnGovernment = Nothing
         End Try
@@ -334,7 +334,7 @@ Public Class bTrnGovernment
             GetNextChallanNo = dTrnGvtChallanNo.GetNextChallanNo(pAcNo, pTrnDate, pBranchId)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextChallanNo", g_modName)
+            Throw LANVOVEXError(ex, "GetNextChallanNo", g_modName)
         Finally
             dTrnGvtChallanNo = Nothing
         End Try

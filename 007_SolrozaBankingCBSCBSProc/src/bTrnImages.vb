@@ -7,7 +7,7 @@ Imports Solroza.Banking.CBS.CBSData
 ''' <summary>
 ''' Business object for one transaction image record. rsMain keeps the table from the last load, and
 ''' FillProperties and FillRs copy values between its first row and the fields. Every method
-''' rethrows errors through VSTLError with its own name and the module name.
+''' rethrows errors through LANVOVEXError with its own name and the module name.
 ''' </summary>
 Public Class bTrnImages
     Inherits BusinessCommon
@@ -184,7 +184,7 @@ Public Class bTrnImages
                     mvarRecNo = IIf(IsDBNull(.Item("RecNo")), 0, .Item("RecNo"))
                 End With
             Catch myError As Exception
-                Throw VSTLError(myError, "FillProperties", gModuleName)
+                Throw LANVOVEXError(myError, "FillProperties", gModuleName)
             End Try
         End If
     End Sub
@@ -215,7 +215,7 @@ Public Class bTrnImages
                     .Item("PassportFileName") = mvarPassportFileName
                 End With
             Catch myError As Exception
-                Throw VSTLError(myError, "FillRs", gModuleName)
+                Throw LANVOVEXError(myError, "FillRs", gModuleName)
             End Try
         End If
     End Sub
@@ -239,7 +239,7 @@ Public Class bTrnImages
             End If
             rsData = Nothing
         Catch myError As Exception
-            Throw VSTLError(myError, "GetRecord", gModuleName)
+            Throw LANVOVEXError(myError, "GetRecord", gModuleName)
         End Try
 
     End Function
@@ -257,7 +257,7 @@ Public Class bTrnImages
             End If
             rsData = Nothing
         Catch myError As Exception
-            Throw VSTLError(myError, "GetRecordByRecNo", gModuleName)
+            Throw LANVOVEXError(myError, "GetRecordByRecNo", gModuleName)
         End Try
 
     End Function
@@ -296,7 +296,7 @@ Public Class bTrnImages
                 Call FillProperties()
             End If
         Catch myError As Exception
-            Throw VSTLError(myError, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(myError, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -307,7 +307,7 @@ Public Class bTrnImages
             GetListSearchPersonName = rsData.GetListSearchPersonName(iPersonName)
             rsData = Nothing
         Catch myError As Exception
-            Throw VSTLError(myError, "GetListSearchPersonName", gModuleName)
+            Throw LANVOVEXError(myError, "GetListSearchPersonName", gModuleName)
         End Try
     End Function
 
@@ -326,7 +326,7 @@ Public Class bTrnImages
                                                                          pPassportNoCnd, pBrCode, pStDate, pEndDate)
             rsData = Nothing
         Catch myError As Exception
-            Throw VSTLError(myError, "GetListBySpecificCriteria", gModuleName)
+            Throw LANVOVEXError(myError, "GetListBySpecificCriteria", gModuleName)
 
         End Try
     End Function
@@ -340,7 +340,7 @@ Public Class bTrnImages
             GetList = rsData.GetList(iPersonName, pBirthYear, pNicNumber, pPassportNo, pBrCode)
             rsData = Nothing
         Catch myError As Exception
-            Throw VSTLError(myError, "GetList", gModuleName)
+            Throw LANVOVEXError(myError, "GetList", gModuleName)
 
         End Try
     End Function
@@ -531,7 +531,7 @@ Public Class bTrnDocuments
                     mvarDocument = Nothing
                 Else
                     ' The column must hold a byte array. Any other type fails the cast and is
-                    ' rethrown through VSTLError.
+                    ' rethrown through LANVOVEXError.
                     mvarDocument = CType(.Item("Document"), Byte())
                 End If
                 mvarEntryOpr = IIf(IsDBNull(.Item("EntryOpr")), 0, .Item("EntryOpr"))
@@ -546,7 +546,7 @@ Public Class bTrnDocuments
                 mvarAuthoNode = IIf(IsDBNull(.Item("AuthoNode")), 0, .Item("AuthoNode"))
             End With
         Catch myError As Exception
-            Throw VSTLError(myError, "FillProperties", gModuleName)
+            Throw LANVOVEXError(myError, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -581,7 +581,7 @@ Public Class bTrnDocuments
                 .Item("AuthoNode") = IIf(mvarAuthoNode = 0, System.DBNull.Value, mvarAuthoNode)
             End With
         Catch myError As Exception
-            Throw VSTLError(myError, "FillRs", gModuleName)
+            Throw LANVOVEXError(myError, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -598,7 +598,7 @@ Public Class bTrnDocuments
             End If
             rsData = Nothing
         Catch myError As Exception
-            Throw VSTLError(myError, "GetRecord", gModuleName)
+            Throw LANVOVEXError(myError, "GetRecord", gModuleName)
         End Try
 
     End Function
@@ -619,7 +619,7 @@ Public Class bTrnDocuments
             End If
 
             ' Unlike bTrnImages, FillRs here has no guard. Calling it in update mode with no
-            ' loaded row throws, and the error is rethrown through VSTLError.
+            ' loaded row throws, and the error is rethrown through LANVOVEXError.
             Call FillRs()
 
             InsertUpdateRecord = rsData.InsertUpdateRecord(rsMain)
@@ -628,7 +628,7 @@ Public Class bTrnDocuments
                 Call FillProperties()
             End If
         Catch myError As Exception
-            Throw VSTLError(myError, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(myError, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -640,7 +640,7 @@ Public Class bTrnDocuments
             ' Returns whatever table the data layer returns, with no empty-table default.
             GetDocumentListForTrn = rsData.GetDocumentListForTrn(pDailyAuto, pTrnDate, pTransactionCode, pIsForAutho)
         Catch myError As Exception
-            Throw VSTLError(myError, "GetDocumentListForTrn", gModuleName)
+            Throw LANVOVEXError(myError, "GetDocumentListForTrn", gModuleName)
         End Try
     End Function
 End Class

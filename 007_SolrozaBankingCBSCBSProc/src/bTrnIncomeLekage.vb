@@ -268,7 +268,7 @@ Public Class bTrnIncomeLekage
     ''' Copies the first row of rsMain into the properties. A NULL number becomes 0 and a NULL
     ''' string becomes "". TrnDate is the exception: it stays DBNull, which is why it is typed
     ''' Object. Values are narrowed implicitly, so a column value that cannot convert to the
-    ''' property type throws, and the error is wrapped by VSTLError.
+    ''' property type throws, and the error is wrapped by LANVOVEXError.
     ''' </summary>
     Private Sub FillProperties()
         Try
@@ -297,7 +297,7 @@ Public Class bTrnIncomeLekage
             isIncomeLekage = IIf(IsDBNull(rsMain.Rows(0)("isInComeLekage")), 0, rsMain.Rows(0)("isInComeLekage"))
             TrnAmount = IIf(IsDBNull(rsMain.Rows(0)("TrnAmount")), 0, rsMain.Rows(0)("TrnAmount"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
     ''' <summary>
@@ -339,7 +339,7 @@ Public Class bTrnIncomeLekage
             dr("TrnAmount") = TrnAmount
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
 
     End Sub
@@ -359,7 +359,7 @@ Public Class bTrnIncomeLekage
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             rsTrnIncomeLekage = Nothing
         End Try
@@ -388,7 +388,7 @@ Public Class bTrnIncomeLekage
             FillRs()
             InsertUpdateRecord = rsTrnIncomeLekage.InsertUpdateRecord(rsMain)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             rsTrnIncomeLekage = Nothing
         End Try

@@ -253,7 +253,7 @@ Public Class bTrnLoanDetails : Inherits BusinessCommon
             InsuranceChg = IIf(IsDBNull(rsMain.Rows(0).Item("InsuranceChg")), _
                        0, rsMain.Rows(0).Item("InsuranceChg"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
     ''' <summary>
@@ -285,7 +285,7 @@ Public Class bTrnLoanDetails : Inherits BusinessCommon
             dr.Item("LateIntRec") = IIf(LateIntRec = 0, System.DBNull.Value, LateIntRec)
             dr.Item("InsuranceChg") = InsuranceChg
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -307,7 +307,7 @@ Public Class bTrnLoanDetails : Inherits BusinessCommon
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             mDatAccess = Nothing
         End Try
@@ -334,7 +334,7 @@ Public Class bTrnLoanDetails : Inherits BusinessCommon
             mFuncValue = mDatAccess.InsertUpdateRecord(rsMain)
             Return mFuncValue
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             mDatAccess = Nothing
         End Try
@@ -374,7 +374,7 @@ Public Class bTrnLoanDetails : Inherits BusinessCommon
             Next i
             RevertIntAppAmt = True
         Catch ex As Exception
-            Throw VSTLError(ex, "RevertIntAppAmt", g_modName)
+            Throw LANVOVEXError(ex, "RevertIntAppAmt", g_modName)
         Finally
             ' rsTemp is Nothing if fetching the list threw, hence the check before clearing it.
             If Not rsTemp Is Nothing Then

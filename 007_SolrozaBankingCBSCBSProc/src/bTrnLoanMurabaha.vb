@@ -201,7 +201,7 @@ Public Class bTrnLoanMurabaha : Inherits BusinessCommon
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gmodulename)
+            Throw LANVOVEXError(ex, "FillProperties", gmodulename)
         End Try
     End Sub
 
@@ -230,7 +230,7 @@ Public Class bTrnLoanMurabaha : Inherits BusinessCommon
                 .Rows(0).Item("AuthoNode") = IIf(AuthoNode = 0, System.DBNull.Value, AuthoNode)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gmodulename)
+            Throw LANVOVEXError(ex, "FillRs", gmodulename)
         End Try
     End Sub
 
@@ -255,7 +255,7 @@ Public Class bTrnLoanMurabaha : Inherits BusinessCommon
                 GetRecord = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gmodulename)
+            Throw LANVOVEXError(ex, "GetRecord", gmodulename)
         End Try
     End Function
 
@@ -292,8 +292,8 @@ Public Class bTrnLoanMurabaha : Inherits BusinessCommon
 
             rsMain = Nothing
         Catch ex As Exception
-            ' Errors are rethrown through VSTLError with the method and module names.
-            Throw VSTLError(ex, "InsertUpdateRecord", gmodulename)
+            ' Errors are rethrown through LANVOVEXError with the method and module names.
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gmodulename)
         End Try
     End Function
 End Class

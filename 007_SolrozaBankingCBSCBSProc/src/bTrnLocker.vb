@@ -282,7 +282,7 @@ Public Class bTrnLocker
 
     ''' <summary>
     ''' Copies row 0 of rsMain into the properties, so at least one row is required; otherwise the
-    ''' index error is rethrown through VSTLError. Null numbers become 0, null strings become "",
+    ''' index error is rethrown through LANVOVEXError. Null numbers become 0, null strings become "",
     ''' and null dates stay DBNull, so callers must test dates for DBNull before treating them as
     ''' Date.
     ''' </summary>
@@ -326,7 +326,7 @@ Public Class bTrnLocker
             mvarRentPeriod = IIf(IsDBNull(rsMain.Rows(0)("RentPeriod")), 0, rsMain.Rows(0)("RentPeriod"))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -377,7 +377,7 @@ Public Class bTrnLocker
             dr.Item("RentPeriod") = IIf(RentPeriod = 0, DBNull.Value, RentPeriod)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -401,7 +401,7 @@ Public Class bTrnLocker
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             Obj = Nothing
         End Try
@@ -433,7 +433,7 @@ Public Class bTrnLocker
             Return blnSuccess
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
 
         Finally
             Obj = Nothing

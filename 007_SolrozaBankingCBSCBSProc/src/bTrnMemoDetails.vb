@@ -96,7 +96,7 @@ Public Class bTrnMemoDetails
             rs = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -115,7 +115,7 @@ Public Class bTrnMemoDetails
             rs.Rows(0)("Operator") = IIf(OperatorID = 0, DBNull.Value, OperatorID)
             rs = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -134,7 +134,7 @@ Public Class bTrnMemoDetails
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             Obj = Nothing
         End Try
@@ -167,7 +167,7 @@ Public Class bTrnMemoDetails
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 
         Finally
             Obj = Nothing
@@ -190,7 +190,7 @@ Public Class bTrnMemoDetails
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByDailyAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByDailyAuto", gModuleName)
         Finally
             Obj = Nothing
         End Try
@@ -210,7 +210,7 @@ Public Class bTrnMemoDetails
             End If
             oUser = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByDailyAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByDailyAuto", gModuleName)
         End Try
     End Function
     'Added function on 08-July-2006
@@ -275,7 +275,7 @@ Public Class bTrnMemoDetails
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidEntryForMemo", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidEntryForMemo", gModuleName)
         Finally
             oDailyTrn = Nothing
         End Try

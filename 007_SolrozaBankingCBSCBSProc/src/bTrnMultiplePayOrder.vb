@@ -4,7 +4,7 @@ Imports System.Transactions
 ''' <summary>
 ''' Thin business wrapper. Each method builds its own data-layer object, passes its arguments
 ''' through unchanged and returns the result as is. No checks are made here. A failure never
-''' comes back as False or Nothing; it is rethrown through VSTLError with the method name and
+''' comes back as False or Nothing; it is rethrown through LANVOVEXError with the method name and
 ''' gModuleName.
 ''' </summary>
 Public Class bTrnMultiplePayOrder : Inherits BusinessCommon
@@ -29,7 +29,7 @@ Public Class bTrnMultiplePayOrder : Inherits BusinessCommon
         Catch ex As Exception
             ' This text names the failing method in the wrapped error and must match the
             ' function name.
-            Throw VSTLError(ex, "GetGLAccountTransactionsList", gModuleName)
+            Throw LANVOVEXError(ex, "GetGLAccountTransactionsList", gModuleName)
         Finally
             ' Only clears the local reference. The result has already been copied to dtTrf.
             dTrf = Nothing
@@ -48,7 +48,7 @@ Public Class bTrnMultiplePayOrder : Inherits BusinessCommon
             dBKD = New CBSData.dTrnMultiplePayOrder
             boolOK = dBKD.AddRecords(dt)
         Catch ex As Exception
-            Throw VSTLError(ex, "AddRecords", gModuleName)
+            Throw LANVOVEXError(ex, "AddRecords", gModuleName)
         Finally
             dBKD = Nothing
         End Try
@@ -63,7 +63,7 @@ Public Class bTrnMultiplePayOrder : Inherits BusinessCommon
             d = New CBSData.dTrnMultiplePayOrder
             dt = d.GetEmptyDataTable
         Catch ex As Exception
-            Throw VSTLError(ex, "GetEmptyDataTable", gModuleName)
+            Throw LANVOVEXError(ex, "GetEmptyDataTable", gModuleName)
         Finally
             d = Nothing
         End Try
@@ -78,7 +78,7 @@ Public Class bTrnMultiplePayOrder : Inherits BusinessCommon
             d = New CBSData.dTrnMultiplePayOrder
             dt = d.GetListForAuthoDisplay(BatchAuto)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthoDisplay", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForAuthoDisplay", gModuleName)
         Finally
             d = Nothing
         End Try
@@ -97,7 +97,7 @@ Public Class bTrnMultiplePayOrder : Inherits BusinessCommon
             d = New CBSData.dTrnMultiplePayOrder
             boolUpdated = d.MarkStatusAsPassOrReject(pBatchAuto, pStatus, pSpr, pAuthoNode)
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkStatusAsPassOrReject", gModuleName)
+            Throw LANVOVEXError(ex, "MarkStatusAsPassOrReject", gModuleName)
         Finally
             d = Nothing
         End Try
@@ -112,7 +112,7 @@ Public Class bTrnMultiplePayOrder : Inherits BusinessCommon
             d = New CBSData.dTrnMultiplePayOrder
             dt = d.GetRecordsByBatchAuto(pBatchAutoNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordsByBatchAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordsByBatchAuto", gModuleName)
         Finally
             d = Nothing
         End Try
@@ -127,7 +127,7 @@ Public Class bTrnMultiplePayOrder : Inherits BusinessCommon
             d = New CBSData.dTrnMultiplePayOrder
             dt = d.GetUnAuthorisedList(pBranchCode, pDDPOInd)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedList", gModuleName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedList", gModuleName)
         Finally
             d = Nothing
         End Try
@@ -145,7 +145,7 @@ Public Class bTrnMultiplePayOrder : Inherits BusinessCommon
             d = New CBSData.dTrnMultiplePayOrder
             boolOK = d.MarkDailyTrnGLAcRecAsRejected(pTrnAuto, pTrnDate, pBranchCode, pNewDailyAuto)
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkDailyTrnGLAcRecAsRejected", gModuleName)
+            Throw LANVOVEXError(ex, "MarkDailyTrnGLAcRecAsRejected", gModuleName)
         Finally
             d = Nothing
         End Try
@@ -160,7 +160,7 @@ Public Class bTrnMultiplePayOrder : Inherits BusinessCommon
             d = New CBSData.dTrnMultiplePayOrder
             boolOK = d.UpdateDDPODailyAuto(pAuto, pDDPODailyAuto)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateDDPODailyAuto", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateDDPODailyAuto", gModuleName)
         Finally
             d = Nothing
         End Try

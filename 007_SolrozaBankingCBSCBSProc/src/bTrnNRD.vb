@@ -68,7 +68,7 @@ Public Class bTrnNRD
           Spr = IIf(IsDBNull(rsMain.Rows(0).Item("Spr")), 0, rsMain.Rows(0).Item("Spr"))
           Authorised = IIf(IsDBNull(rsMain.Rows(0).Item("Authorised")), 0, rsMain.Rows(0).Item("Authorised"))
           Catch ex As Exception
-              Throw VSTLError(ex, "FillProperties", g_modName)
+              Throw LANVOVEXError(ex, "FillProperties", g_modName)
           End Try
       End Sub
 
@@ -100,7 +100,7 @@ Public Class bTrnNRD
               .Rows(0).Item("Authorised") = Authorised
           End With
           Catch ex As Exception
-              Throw VSTLError(ex, "FillRs", g_modName)
+              Throw LANVOVEXError(ex, "FillRs", g_modName)
           End Try
       End Sub
 
@@ -118,7 +118,7 @@ Public Class bTrnNRD
               FillProperties()
               GetRecordByDailyAuto = True
           Catch ex As Exception
-              Throw VSTLError(ex, "GetRecordByDailyAuto", g_modName)
+              Throw LANVOVEXError(ex, "GetRecordByDailyAuto", g_modName)
           Finally
               UData = Nothing
           End Try
@@ -138,7 +138,7 @@ ErrorHandler:
       FillProperties()
       GetRecordByAuto = True
     Catch ex As Exception
-      Throw VSTLError(ex, "GetRecordByAuto", g_modName)
+      Throw LANVOVEXError(ex, "GetRecordByAuto", g_modName)
     Finally
       UData = Nothing
     End Try
@@ -166,7 +166,7 @@ ErrorHandler:
                   FillProperties()
               End If
           Catch ex As Exception
-              Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+              Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
           Finally
               UData = Nothing
           End Try
@@ -179,7 +179,7 @@ ErrorHandler:
               ' The dates are passed through unchanged.
               Return dTrn.GetList(pFromTrnDate, pToTrnDate)
           Catch ex As Exception
-              Throw VSTLError(ex, "GetList", g_modName)
+              Throw LANVOVEXError(ex, "GetList", g_modName)
           Finally
               dTrn = Nothing
           End Try
@@ -213,7 +213,7 @@ ErrorHandler:
 
         IsValid = True
           Catch ex As Exception
-              Throw VSTLError(ex, "IsValid", g_modName)
+              Throw LANVOVEXError(ex, "IsValid", g_modName)
           End Try
       End Function
 

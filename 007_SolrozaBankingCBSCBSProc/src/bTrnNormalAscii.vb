@@ -13,7 +13,7 @@ Public Class bTrnNormalAscii
 	Inherits BusinessCommon
 
     ''' <summary>
-    ''' Passed to VSTLError so that wrapped exceptions name this class.
+    ''' Passed to LANVOVEXError so that wrapped exceptions name this class.
     ''' </summary>
     Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bTrnNormalAscii"
 
@@ -312,7 +312,7 @@ Public Class bTrnNormalAscii
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         Finally
         End Try
 
@@ -350,7 +350,7 @@ Public Class bTrnNormalAscii
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         Finally
         End Try
 
@@ -376,7 +376,7 @@ Public Class bTrnNormalAscii
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             objDTrnNormalAscii = Nothing
         End Try
@@ -419,7 +419,7 @@ Public Class bTrnNormalAscii
             End If
             InsertUpdateRecord = lblnIsUpdate
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             objDTrnNormalAscii = Nothing
         End Try
@@ -434,7 +434,7 @@ Public Class bTrnNormalAscii
             GetNextBatchId = objDTrnNormalAscii.GetNextBatchId(lgBranchId, dblPrimaryAcno)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNextBatchId", gModuleName)
+            Throw LANVOVEXError(ex, "GetNextBatchId", gModuleName)
         Finally
             objDTrnNormalAscii = Nothing
         End Try
@@ -448,7 +448,7 @@ Public Class bTrnNormalAscii
             GetValidListByBatchId = objDTrnNormalAscii.GetValidListByBatchId(lgBranchId, lgBatchId, dblPrimaryAcno)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetValidListByBatchId", gModuleName)
+            Throw LANVOVEXError(ex, "GetValidListByBatchId", gModuleName)
         Finally
             objDTrnNormalAscii = Nothing
         End Try
@@ -463,7 +463,7 @@ Public Class bTrnNormalAscii
             GetInValidListByBatchId = objDTrnNormalAscii.GetInValidListByBatchId(lgBranchId, lgBatchId, dblPrimaryAcno)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetInValidListByBatchId", gModuleName)
+            Throw LANVOVEXError(ex, "GetInValidListByBatchId", gModuleName)
         Finally
             objDTrnNormalAscii = Nothing
         End Try
@@ -520,7 +520,7 @@ Public Class bTrnNormalAscii
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         Finally
             objDailyTransactions = Nothing
         End Try
@@ -846,7 +846,7 @@ Public Class bTrnNormalAscii
             PassReject = lblnIsupdate
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PassReject", gModuleName)
+            Throw LANVOVEXError(ex, "PassReject", gModuleName)
         Finally
             objDClearing = Nothing
             objDailyTrn = Nothing
@@ -865,7 +865,7 @@ Public Class bTrnNormalAscii
             GetListForAuthorisation = objDTrnNormalAscii.GetListForAuthorisation(lgBranchId)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAuthorisation", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForAuthorisation", gModuleName)
         Finally
             objDTrnNormalAscii = Nothing
         End Try
@@ -880,7 +880,7 @@ Public Class bTrnNormalAscii
             GetInValidListForAutho = objDTrnNormalAscii.GetInValidListForAutho(lgBranchCode, lgBatchId, dblPrimAcno)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetInValidListForAutho", gModuleName)
+            Throw LANVOVEXError(ex, "GetInValidListForAutho", gModuleName)
         Finally
             objDTrnNormalAscii = Nothing
         End Try
@@ -895,7 +895,7 @@ Public Class bTrnNormalAscii
             GetValidListForAutho = objDTrnNormalAscii.GetValidListForAutho(lgBranchCode, lgBatchId, dblPrimAcno)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetValidListForAutho", gModuleName)
+            Throw LANVOVEXError(ex, "GetValidListForAutho", gModuleName)
         Finally
             objDTrnNormalAscii = Nothing
         End Try
@@ -909,7 +909,7 @@ Public Class bTrnNormalAscii
             GetPrimaryAcRecordForAutho = objDTrnNormalAscii.GetPrimaryAcRecordForAutho(lgBranchId, dblPrimaryAcno, lgBatchId)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetPrimaryAcRecordForAutho", gModuleName)
+            Throw LANVOVEXError(ex, "GetPrimaryAcRecordForAutho", gModuleName)
         Finally
             objDTrnNormalAscii = Nothing
         End Try
@@ -1017,7 +1017,7 @@ Public Class bTrnNormalAscii
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CreateCFATransaction", gModuleName)
+            Throw LANVOVEXError(ex, "CreateCFATransaction", gModuleName)
         Finally
             objCFATrn = Nothing
         End Try
@@ -1041,7 +1041,7 @@ Public Class bTrnNormalAscii
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsMOFVoucher", gModuleName)
+            Throw LANVOVEXError(ex, "IsMOFVoucher", gModuleName)
         Finally
             objAcHODetails = Nothing
         End Try

@@ -14,7 +14,7 @@ Imports Solroza.Banking.CBS.CBSProc.DLTbMain
 Public Class bTrnOthPayment : Inherits BusinessCommon : Implements IDisposable
    Public DailyTrans As bDailyTransactions
    ''' <summary>
-   ''' Passed to VSTLError so that errors name this class.
+   ''' Passed to LANVOVEXError so that errors name this class.
    ''' </summary>
    Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bTrnOthPayment"
    Private disposed As Boolean = False
@@ -281,7 +281,7 @@ Public Class bTrnOthPayment : Inherits BusinessCommon : Implements IDisposable
             VendorCode = IIf(IsDBNull(.Rows(0).Item("VendorCode")), 0, .Rows(0).Item("VendorCode"))
          End With
       Catch ex As Exception
-         Throw VSTLError(ex, "FillProperties", gModuleName)
+         Throw LANVOVEXError(ex, "FillProperties", gModuleName)
       End Try
    End Sub
 
@@ -318,14 +318,14 @@ Public Class bTrnOthPayment : Inherits BusinessCommon : Implements IDisposable
             .Rows(0).Item("VendorCode") = IIf(VendorCode = 0, DBNull.Value, VendorCode)
          End With
       Catch ex As Exception
-         Throw VSTLError(ex, "FillRs", gModuleName)
+         Throw LANVOVEXError(ex, "FillRs", gModuleName)
       End Try
    End Sub
 
    Private Sub SaveAll()
       Try
       Catch ex As Exception
-         Throw VSTLError(ex, "SaveAll", gModuleName)
+         Throw LANVOVEXError(ex, "SaveAll", gModuleName)
       End Try
    End Sub
 
@@ -342,7 +342,7 @@ Public Class bTrnOthPayment : Inherits BusinessCommon : Implements IDisposable
             GetRecord = True
          End If
       Catch ex As Exception
-         Throw VSTLError(ex, "GetRecord", gModuleName)
+         Throw LANVOVEXError(ex, "GetRecord", gModuleName)
       Finally
          Dl = Nothing
       End Try
@@ -378,7 +378,7 @@ Public Class bTrnOthPayment : Inherits BusinessCommon : Implements IDisposable
             End If
          End If
       Catch ex As Exception
-         Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+         Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
       Finally
          Dl = Nothing
          objDailyTrnConfirm = Nothing
@@ -391,7 +391,7 @@ Public Class bTrnOthPayment : Inherits BusinessCommon : Implements IDisposable
          Dl = New dTrnOthPayment()
          GetListForDatenBranch = Dl.GetListForDatenBranch(PDate, pBranchCode)
       Catch ex As Exception
-         Throw VSTLError(ex, "GetListForDatenBranch", gModuleName)
+         Throw LANVOVEXError(ex, "GetListForDatenBranch", gModuleName)
       Finally
          Dl = Nothing
       End Try
@@ -402,7 +402,7 @@ Public Class bTrnOthPayment : Inherits BusinessCommon : Implements IDisposable
          Dl = New dTrnOthPayment()
          GetList = Dl.GetList()
       Catch ex As Exception
-         Throw VSTLError(ex, "GetList", gModuleName)
+         Throw LANVOVEXError(ex, "GetList", gModuleName)
       Finally
          Dl = Nothing
       End Try
@@ -504,7 +504,7 @@ Public Class bTrnOthPayment : Inherits BusinessCommon : Implements IDisposable
          End With
 
       Catch ex As Exception
-         Throw VSTLError(ex, "PostAcEntryforTDSGovPay", gModuleName)
+         Throw LANVOVEXError(ex, "PostAcEntryforTDSGovPay", gModuleName)
       Finally
          ObjTDSPay = Nothing
          ObjAType = Nothing
@@ -528,7 +528,7 @@ ExitFunction:
          End If
          InsUpdPayToGov = ObjTDSPay.InsUpdForGov(pStartDate, pEndDate, PaymentDate, PaymentBank, PaymentBranch, PaymentRemarks, PaymentOpr, Me.DailyAuto, 0, Me.PaymentMode, 0)
       Catch ex As Exception
-         Throw VSTLError(ex, "InsUpdPayToGov", gModuleName)
+         Throw LANVOVEXError(ex, "InsUpdPayToGov", gModuleName)
       Finally
          ObjTDSPay = Nothing
       End Try

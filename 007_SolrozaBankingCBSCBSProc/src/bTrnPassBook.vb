@@ -88,7 +88,7 @@ Public Class bTrnPassBook : Inherits BusinessCommon
                 Printed = IIf(IsDBNull(.Rows(0)("Printed")), 0, .Rows(0)("Printed"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -108,7 +108,7 @@ Public Class bTrnPassBook : Inherits BusinessCommon
             .Rows(0)("Printed") = Printed
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -125,7 +125,7 @@ Public Class bTrnPassBook : Inherits BusinessCommon
                 End If
             End Using
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Function
 
@@ -150,7 +150,7 @@ Public Class bTrnPassBook : Inherits BusinessCommon
                 InsertUpdateRecord = _dclass.InsertUpdateRecord(rsMain)
             End Using
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 End Class

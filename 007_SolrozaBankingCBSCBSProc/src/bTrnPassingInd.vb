@@ -75,7 +75,7 @@ Public Class bTrnPassingInd : Inherits BusinessCommon
                 Remarks = IIf(IsDBNull(.Rows(0)("Remarks")), "", .Rows(0)("Remarks"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -93,7 +93,7 @@ Public Class bTrnPassingInd : Inherits BusinessCommon
                 .Rows(0)("Remarks") = IIf(Remarks = "", DBNull.Value, Remarks)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -111,7 +111,7 @@ Public Class bTrnPassingInd : Inherits BusinessCommon
                 End If
             End Using
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef UpdateMode As EnumClass.DataUpdateEnum) As Boolean
@@ -134,7 +134,7 @@ Public Class bTrnPassingInd : Inherits BusinessCommon
                 InsertUpdateRecord = _dclass.InsertUpdateRecord(rsMain)
             End Using
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     'COMMON
@@ -163,7 +163,7 @@ Public Class bTrnPassingInd : Inherits BusinessCommon
                 Next
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GeneratePassIndEntries", gModuleName)
+            Throw LANVOVEXError(ex, "GeneratePassIndEntries", gModuleName)
         End Try
     End Function
 

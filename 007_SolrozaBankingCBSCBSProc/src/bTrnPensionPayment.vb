@@ -156,7 +156,7 @@ Public Class bTrnPensionPayment : Inherits BusinessCommon : Implements IDisposab
             Me.Status = CShort(IIf((IsDBNull(rsMain.Rows(0)("Status"))) = True, 0, rsMain.Rows(0)("Status")))
             Me.Vouchertype = CShort(IIf((IsDBNull(rsMain.Rows(0)("Vouchertype"))) = True, 0, rsMain.Rows(0)("Vouchertype")))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -183,7 +183,7 @@ Public Class bTrnPensionPayment : Inherits BusinessCommon : Implements IDisposab
                 .Rows(0)("Vouchertype") = IIf(Vouchertype = 0, DBNull.Value, Vouchertype)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -202,7 +202,7 @@ Public Class bTrnPensionPayment : Inherits BusinessCommon : Implements IDisposab
             End If
             lData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -219,7 +219,7 @@ Public Class bTrnPensionPayment : Inherits BusinessCommon : Implements IDisposab
             End If
             lData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByDailyAuto", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordByDailyAuto", g_modName)
         End Try
     End Function
 
@@ -245,20 +245,20 @@ Public Class bTrnPensionPayment : Inherits BusinessCommon : Implements IDisposab
             If InsertUpdateRecord Then
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
     ''' <summary>
     ''' Returns the data layer's list for one branch and a TrnDate range. Errors come back wrapped
-    ''' by VSTLError.
+    ''' by LANVOVEXError.
     ''' </summary>
     Public Function GetList(ByVal pBranchCode As Integer, ByVal pFromTrnDate As Date, ByVal pToTrnDate As Date) As DataTable
         Try
             Dim lData As New CBSData.dTrnPensionPayment
             GetList = lData.GetList(pBranchCode, pFromTrnDate, pToTrnDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         End Try
     End Function
 

@@ -171,7 +171,7 @@ Public Class bTrnPointDetails : Inherits BusinessCommon
                 Me.AcType = CShort(IIf((IsDBNull(.Rows(0)("AcType"))) = True, 0, .Rows(0)("AcType")))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -196,7 +196,7 @@ Public Class bTrnPointDetails : Inherits BusinessCommon
                 .Rows(0)("AcType") = AcType
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -217,7 +217,7 @@ Public Class bTrnPointDetails : Inherits BusinessCommon
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             lData = Nothing
         End Try
@@ -243,7 +243,7 @@ Public Class bTrnPointDetails : Inherits BusinessCommon
             FillRs()
             InsertUpdateRecord = lData.InsertUpdateRecord(rsMain)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             lData = Nothing
         End Try

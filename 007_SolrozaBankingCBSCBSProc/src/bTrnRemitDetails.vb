@@ -14,7 +14,7 @@ Public Class bTrnRemitDetails
     Implements IDisposable
 
     ''' <summary>
-    ''' The module name passed to VSTLError, so rethrown errors carry this class.
+    ''' The module name passed to LANVOVEXError, so rethrown errors carry this class.
     ''' </summary>
     Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bTrnRemitDetails"
 
@@ -625,9 +625,9 @@ Public Class bTrnRemitDetails
             End With
 
         Catch ex As Exception
-            ' The error is rethrown through VSTLError with this method's name and the module name,
+            ' The error is rethrown through LANVOVEXError with this method's name and the module name,
             ' so nothing is swallowed.
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
 
         End Try
     End Sub
@@ -738,7 +738,7 @@ Public Class bTrnRemitDetails
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
 
         End Try
     End Sub
@@ -765,7 +765,7 @@ Public Class bTrnRemitDetails
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
 
         Finally
             objBMain = Nothing
@@ -809,7 +809,7 @@ Public Class bTrnRemitDetails
             Return objBMain.InsertUpdateRecord(rsMain)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             objBMain = Nothing
         End Try
@@ -845,7 +845,7 @@ Public Class bTrnRemitDetails
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetRecordOnDDPONo", gModuleName)
+            Throw LANVOVEXError(ex, "fGetRecordOnDDPONo", gModuleName)
 
         Finally
             rs = Nothing
@@ -858,7 +858,7 @@ Public Class bTrnRemitDetails
         Try
 
         Catch ex As Exception
-            Throw VSTLError(ex, "SaveAll", gModuleName)
+            Throw LANVOVEXError(ex, "SaveAll", gModuleName)
 
         End Try
 
@@ -917,7 +917,7 @@ Public Class bTrnRemitDetails
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForPrinting", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForPrinting", gModuleName)
 
         Finally
             ' Clearing the local does not affect the table already assigned as the return value.
@@ -935,7 +935,7 @@ Public Class bTrnRemitDetails
 
             GetDDQryDetails = objTrnClearing.GetDDQryDetails(pDDNo, pDDAlpha, pIssueBr, pIssueDate, pAmt, pPayingBr)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDDQryDetails", gModuleName)
+            Throw LANVOVEXError(ex, "GetDDQryDetails", gModuleName)
         Finally
             objTrnClearing = Nothing
         End Try
@@ -949,7 +949,7 @@ Public Class bTrnRemitDetails
 
             GetListForDDAdvicePrinting = objTrnClearing.GetListForDDAdvicePrinting(iBranchId, vTrnDate, dblDDAcNo, SUBTRCODE, iAdviceType, stBranchId, EndBranchId, StDDAmt, EndDDAmt)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForDDAdvicePrinting", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForDDAdvicePrinting", gModuleName)
         Finally
             objTrnClearing = Nothing
         End Try
@@ -964,7 +964,7 @@ Public Class bTrnRemitDetails
 
             GetListForDDIssueRegisterPrinting = objTrnClearing.GetListForDDIssueRegisterPrinting(mFormtype, iBranchId, dblDDAcNo, SUBTRCODE, iAdviceType, vStartDate, vEndDate, BankSelection, lngRemBranchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForDDIssueRegisterPrinting", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForDDIssueRegisterPrinting", gModuleName)
         Finally
             objTrnClearing = Nothing
         End Try
@@ -979,7 +979,7 @@ Public Class bTrnRemitDetails
 
             GetListForDDAsciiAUCB = objTrnClearing.GetListForDDAsciiAUCB(mFormtype, iBranchId, dblDDAcNo, SUBTRCODE, iAdviceType, vStartDate, vEndDate, BankSelection, lngRemBranchCode, mWorkingDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForDDAsciiAUCB", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForDDAsciiAUCB", gModuleName)
         Finally
             objTrnClearing = Nothing
         End Try
@@ -1004,7 +1004,7 @@ Public Class bTrnRemitDetails
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByInstrNo_Alpha_Date", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByInstrNo_Alpha_Date", gModuleName)
         Finally
             objTrnRemitDetails = Nothing
         End Try
@@ -1028,7 +1028,7 @@ Public Class bTrnRemitDetails
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAlphaNumDate", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByAlphaNumDate", gModuleName)
         Finally
             objTrnRemitDetails = Nothing
         End Try
@@ -1046,7 +1046,7 @@ Public Class bTrnRemitDetails
             objTrnClearing = New Solroza.Banking.CBS.CBSData.dTrnRemitDetails
             GetTotalNonPrintedInstrument = objTrnClearing.GetTotalNonPrintedInstrument(iBranchId, vTrnDate, pSubTrCode, pBankSelection)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTotalNonPrintedInstrument", gModuleName)
+            Throw LANVOVEXError(ex, "GetTotalNonPrintedInstrument", gModuleName)
         Finally
             objTrnClearing = Nothing
         End Try
@@ -1071,7 +1071,7 @@ Public Class bTrnRemitDetails
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTotalNonPrintedInstrument", gModuleName)
+            Throw LANVOVEXError(ex, "GetTotalNonPrintedInstrument", gModuleName)
         Finally
             objTrnRemitDetails = Nothing
         End Try
@@ -1089,7 +1089,7 @@ Public Class bTrnRemitDetails
             rs = (New Solroza.Banking.CBS.CBSData.dTrnRemitDetails).GetListForPaidMarking(Indicator, AcNo, FromTrnDate, ToTrnDate, pBranchCode, pInstNum, pWorkingDate)
             Return rs
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForPaidMarking", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForPaidMarking", gModuleName)
         End Try
     End Function
 
@@ -1125,7 +1125,7 @@ Public Class bTrnRemitDetails
 
             Return objTrnClearing.fGetRecordOnDDNoAndAmountForGrid(pBranchId, pDDAlpha, pDDNo, pDDDate, pRemitCancelType, pAmount, iPrintedNotPrinted, "")
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetRecordOnDDPONo", gModuleName)
+            Throw LANVOVEXError(ex, "fGetRecordOnDDPONo", gModuleName)
         Finally
             rs = Nothing
             objTrnClearing = Nothing
@@ -1153,7 +1153,7 @@ Public Class bTrnRemitDetails
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDDRecordByInstrNoForInwardClgAscii", gModuleName)
+            Throw LANVOVEXError(ex, "GetDDRecordByInstrNoForInwardClgAscii", gModuleName)
         Finally
             objTrnClearing = Nothing
         End Try
@@ -1181,7 +1181,7 @@ Public Class bTrnRemitDetails
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetDDRecordByInstrNoForInwardClgAsciiAndRemBranchCode", gModuleName)
+            Throw LANVOVEXError(ex, "GetDDRecordByInstrNoForInwardClgAsciiAndRemBranchCode", gModuleName)
         Finally
             objTrnClearing = Nothing
         End Try
@@ -1209,7 +1209,7 @@ Public Class bTrnRemitDetails
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByAuto", gModuleName)
 
         Finally
             objBMain = Nothing

@@ -63,7 +63,7 @@ Public Class bTrnSpl
                 Me.MOFDiffAmt = IIf(IsDBNull(.Rows(0).Item("MOFDiffAmt")), 0, .Rows(0).Item("MOFDiffAmt"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -136,7 +136,7 @@ Public Class bTrnSpl
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -284,7 +284,7 @@ Public Class bTrnSpl
     Public Sub SaveAll()
         Try
         Catch ex As Exception
-            Throw VSTLError(ex, "SaveAll", gModuleName)
+            Throw LANVOVEXError(ex, "SaveAll", gModuleName)
         End Try
     End Sub
 
@@ -302,7 +302,7 @@ Public Class bTrnSpl
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -332,7 +332,7 @@ Public Class bTrnSpl
             InsertUpdateRecord = Data.InsertUpdateRecord(rsMain)
             Return InsertUpdateRecord
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             Data = Nothing
         End Try
@@ -354,7 +354,7 @@ Public Class bTrnSpl
             If rsTemp.Rows.Count <> 0 Then
                 ' Particulars holds fields separated by Chr(28). At least four fields are
                 ' needed, because indexes 1 to 3 are read. A DBNull Particulars makes CStr
-                ' throw, and the error is rethrown through VSTLError.
+                ' throw, and the error is rethrown through LANVOVEXError.
                 arrValues = Split(CStr(rsTemp.Rows(0).Item("Particulars")), Chr(28))
                 ' The marker is matched case-insensitively. Val reads only a leading number,
                 ' so a non-numeric field counts as 0.
@@ -377,7 +377,7 @@ Public Class bTrnSpl
             End If
             rsTemp = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetWarningMsgForConstChq", gModuleName)
+            Throw LANVOVEXError(ex, "GetWarningMsgForConstChq", gModuleName)
         End Try
     End Function
     Public Function GetMofAcTrnsForDAB(ByVal pInd As Short, ByVal pPeriodInd As Short, ByVal pFromAcNo As Long, ByVal pToAcNo As Long, ByVal pFromGrpNo As Short, ByVal pToGrpNo As Short, ByVal pFromTrnDate As DateTime, ByVal pToTrnDate As DateTime, ByVal pWorkingDate As DateTime, ByVal pCrDrInd As Short) As DataTable
@@ -387,7 +387,7 @@ Public Class bTrnSpl
             Data = New dTrnSpl
             GetMofAcTrnsForDAB = Data.GetMofAcTrnsForDAB(pInd, pPeriodInd, pFromAcNo, pToAcNo, pFromGrpNo, pToGrpNo, pFromTrnDate, pToTrnDate, pWorkingDate, pCrDrInd)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMofAcTrnsForDAB", gModuleName)
+            Throw LANVOVEXError(ex, "GetMofAcTrnsForDAB", gModuleName)
         Finally
             Data = Nothing
         End Try
@@ -450,7 +450,7 @@ Public Class bTrnSpl
             Next
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidMOfCheque", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidMOfCheque", gModuleName)
         Finally
             Data = Nothing
             objdDailytransactions = Nothing
@@ -488,7 +488,7 @@ Public Class bTrnSpl
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsAccountMOf", gModuleName)
+            Throw LANVOVEXError(ex, "IsAccountMOf", gModuleName)
         Finally
             Data = Nothing
             rs = Nothing
@@ -571,7 +571,7 @@ Public Class bTrnSpl
             Next
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidMOfCheque", gModuleName)
+            Throw LANVOVEXError(ex, "IsValidMOfCheque", gModuleName)
         Finally
             Data = Nothing
             objwDailytransactions = Nothing

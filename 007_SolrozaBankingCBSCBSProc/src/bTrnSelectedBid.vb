@@ -366,9 +366,9 @@ Public Class bTrnSelectedBid
 
             End With
         Catch ex As Exception
-            ' Errors are passed to VSTLError with the method name and g_modName before being
+            ' Errors are passed to LANVOVEXError with the method name and g_modName before being
             ' thrown again, so the failing method can be identified.
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
     ''' <summary>
@@ -387,7 +387,7 @@ Public Class bTrnSelectedBid
             objData = Nothing
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -416,7 +416,7 @@ Public Class bTrnSelectedBid
             ' the same row instead of inserting another.
             Return objData.InsertUpdateRecord(rsMain)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -428,7 +428,7 @@ Public Class bTrnSelectedBid
             Dim objData As New CBSData.dTrnSelectedBid
             Return objData.GetAutoNo()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAutoNo", g_modName)
+            Throw LANVOVEXError(ex, "GetAutoNo", g_modName)
         End Try
     End Function
 
@@ -442,7 +442,7 @@ Public Class bTrnSelectedBid
             Dim objData As New CBSData.dTrnSelectedBid
             dt = objData.GetAuctionsForReceive(sCurrency, BranchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAuctionsForReceive", g_modName)
+            Throw LANVOVEXError(ex, "GetAuctionsForReceive", g_modName)
         End Try
         Return dt
     End Function
@@ -456,7 +456,7 @@ Public Class bTrnSelectedBid
             Dim objData As New CBSData.dTrnSelectedBid
             dt = objData.GetAuctionsForPayment(sCurrency, BranchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAuctionsForPayment", g_modName)
+            Throw LANVOVEXError(ex, "GetAuctionsForPayment", g_modName)
         End Try
         Return dt
     End Function
@@ -469,7 +469,7 @@ Public Class bTrnSelectedBid
             Dim objData As New CBSData.dTrnSelectedBid
             dt = objData.GetAuctionBidsForReceive(AuctionNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAuctionBidsForReceive", g_modName)
+            Throw LANVOVEXError(ex, "GetAuctionBidsForReceive", g_modName)
         End Try
         Return dt
     End Function
@@ -482,7 +482,7 @@ Public Class bTrnSelectedBid
             Dim objData As New CBSData.dTrnSelectedBid
             dt = objData.GetAuctionBidsForPayment(AuctionNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAuctionBidsForPayment", g_modName)
+            Throw LANVOVEXError(ex, "GetAuctionBidsForPayment", g_modName)
         End Try
         Return dt
     End Function
@@ -501,7 +501,7 @@ Public Class bTrnSelectedBid
 
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByReceiveDailyAuto", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordByReceiveDailyAuto", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -517,7 +517,7 @@ Public Class bTrnSelectedBid
 
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByPaymentDailyAuto", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordByPaymentDailyAuto", g_modName)
         End Try
     End Function
 

@@ -256,7 +256,7 @@ Public Class bTrnSuspiciousDetails
             End With
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRecord", gModuleName)
+            Throw LANVOVEXError(ex, "FillRecord", gModuleName)
         End Try
     End Function
 
@@ -268,7 +268,7 @@ Public Class bTrnSuspiciousDetails
         Try
             With dtMain
                 ' These six columns have no DBNull check. A NULL in any of them makes the
-                ' conversion throw, and the error comes back wrapped by VSTLError.
+                ' conversion throw, and the error comes back wrapped by LANVOVEXError.
                 mvarTrnDate = .Rows(0)("TrnDate")
                 mvarBranchCode = .Rows(0)("BranchCode")
                 mvarAuto = .Rows(0)("Auto")
@@ -292,13 +292,13 @@ Public Class bTrnSuspiciousDetails
             End With
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Function
 
     ''' <summary>
     ''' Returns False if no row is found, and dtMain keeps whatever table the data layer returned.
-    ''' Data-layer exceptions are rethrown through VSTLError, not returned as False.
+    ''' Data-layer exceptions are rethrown through LANVOVEXError, not returned as False.
     ''' </summary>
     Public Function GetRecord(ByVal pTrnDate As Date, ByVal pBranchCode As Integer, ByVal pAuto As Long) As Boolean
 
@@ -312,7 +312,7 @@ Public Class bTrnSuspiciousDetails
             Call FillProperties()
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             dTrnSuspiciousDetails = Nothing
         End Try
@@ -332,7 +332,7 @@ Public Class bTrnSuspiciousDetails
             Call FillRecord()
             Return dTrnSuspiciousDetails.InsertRecord(dtMain)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertRecord", gModuleName)
         End Try
     End Function
 
@@ -357,7 +357,7 @@ Public Class bTrnSuspiciousDetails
             End If
             Return ret
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             dTrnSuspiciousDetails = Nothing
         End Try
@@ -372,13 +372,13 @@ Public Class bTrnSuspiciousDetails
         Try
             Return dTrnSuspiciousDetails.UpdateSuspiciousCode(pTrnDate, pBranchCode, pAuto, pNewSuspiciousCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateSuspiciousCode", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateSuspiciousCode", gModuleName)
         Finally
             dTrnSuspiciousDetails = Nothing
         End Try
     End Function
     ''' <summary>
-    ''' Returns the data layer's table as is; a failure is rethrown through VSTLError, not returned
+    ''' Returns the data layer's table as is; a failure is rethrown through LANVOVEXError, not returned
     ''' as Nothing.
     ''' </summary>
     Function GetSuspAcNos(BranchCode As Integer) As DataTable
@@ -386,7 +386,7 @@ Public Class bTrnSuspiciousDetails
         Try
             DT = New dTrnSuspiciousDetails().GetSuspAcNos(BranchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSuspAcNos", gModuleName)
+            Throw LANVOVEXError(ex, "GetSuspAcNos", gModuleName)
         End Try
         Return DT
     End Function
@@ -398,7 +398,7 @@ Public Class bTrnSuspiciousDetails
         Try
             DT = New dTrnSuspiciousDetails().GetSuspDetails(BranchCode, AcNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSuspDetails", gModuleName)
+            Throw LANVOVEXError(ex, "GetSuspDetails", gModuleName)
         End Try
         Return DT
     End Function

@@ -190,7 +190,7 @@ Public Class bTrnTellerReversals
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
     ''' <summary>
@@ -217,7 +217,7 @@ Public Class bTrnTellerReversals
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
     ''' <summary>
@@ -242,7 +242,7 @@ Public Class bTrnTellerReversals
             End If
             InsertUpdateRecord = flgSucc
         Catch ex As Exception
-            Throw (VSTLError(ex, "InsertUpdateRecord", g_modName))
+            Throw (LANVOVEXError(ex, "InsertUpdateRecord", g_modName))
         Finally
             dTrnTellerReversals = Nothing
         End Try
@@ -255,7 +255,7 @@ Public Class bTrnTellerReversals
         Try
             GetListForReversals = dTrnTellerReversals.GetListForReversals(pBranchCode, pTrnDate, pTellerID)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForReversals", g_modName)
+            Throw LANVOVEXError(ex, "GetListForReversals", g_modName)
         Finally
             dTrnTellerReversals = Nothing
         End Try
@@ -442,7 +442,7 @@ Public Class bTrnTellerReversals
             End If
             Return True
         Catch ex As Exception
-            Throw (VSTLError(ex, "IsValidForReversal", g_modName))
+            Throw (LANVOVEXError(ex, "IsValidForReversal", g_modName))
         Finally
             dTrnCashierTransactions = Nothing
             bCashier = Nothing
@@ -540,7 +540,7 @@ Public Class bTrnTellerReversals
             Exit Function
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateReversalEntries", g_modName)
+            Throw LANVOVEXError(ex, "GenerateReversalEntries", g_modName)
         Finally
             dUsers = Nothing
             bCashierTransactions = Nothing

@@ -313,8 +313,8 @@ Public Class bTrnThirdPartyProduct
             End With
 
         Catch ex As Exception
-            'VSTLError
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            'LANVOVEXError
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
 
         End Try
 
@@ -360,8 +360,8 @@ Public Class bTrnThirdPartyProduct
             End With
 
         Catch ex As Exception
-            'VSTLError
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            'LANVOVEXError
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
 
         End Try
     End Sub
@@ -388,8 +388,8 @@ Public Class bTrnThirdPartyProduct
             End If
 
         Catch ex As Exception
-            'VSTLError
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            'LANVOVEXError
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
 
         Finally
             pData = Nothing
@@ -410,8 +410,8 @@ Public Class bTrnThirdPartyProduct
                 mvarAcName = pThirdPartyProductMaster.AcName
             End If
         Catch ex As Exception
-            'VSTLError
-            Throw VSTLError(ex, "FillOtherProperties", gModuleName)
+            'LANVOVEXError
+            Throw LANVOVEXError(ex, "FillOtherProperties", gModuleName)
 
         Finally
             pThirdPartyProductMaster = Nothing
@@ -455,7 +455,7 @@ Public Class bTrnThirdPartyProduct
 
             InsertUpdateRecord = lBoolean
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 
         Finally
             pData = Nothing

@@ -1,6 +1,6 @@
 Imports System.Data.SqlClient
 Imports Solroza.Banking.CBS.Enums.EnumClass
-Imports Solroza.Banking.CBS.CBSProc.basGeneral.basGen
+Imports Solroza.Banking.CBS.CBSProc.basGen
 Imports Solroza.Banking.CBS.CBSData
 
 Partial Public Class bTrnUtility
@@ -207,7 +207,7 @@ Partial Public Class bTrnUtility
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, cFuncName, gModuleName)
+            Throw LANVOVEXError(ex, cFuncName, gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -250,7 +250,7 @@ Partial Public Class bTrnUtility
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, cFuncName, gModuleName)
+            Throw LANVOVEXError(ex, cFuncName, gModuleName)
         Finally
             ' Released on both success and failure.
             objDailyTransactions = Nothing
@@ -273,7 +273,7 @@ Partial Public Class bTrnUtility
                 GetRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, cFuncName, gModuleName)
+            Throw LANVOVEXError(ex, cFuncName, gModuleName)
         Finally
             db = Nothing
         End Try
@@ -309,7 +309,7 @@ Partial Public Class bTrnUtility
             FillRs()
             InsertUpdateRecord = db.InsertUpdateRecord(Me.rsMain)
         Catch ex As Exception
-            Throw VSTLError(ex, cFuncName, gModuleName)
+            Throw LANVOVEXError(ex, cFuncName, gModuleName)
         Finally
             db = Nothing
         End Try

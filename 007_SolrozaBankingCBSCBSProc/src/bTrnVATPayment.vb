@@ -10,7 +10,7 @@ Imports Solroza.Banking.CBS.CBSData
 Public Class bTrnVatPayment
     Inherits BusinessCommon
     ''' <summary>
-    ''' Passed with the method name to VSTLError so that wrapped exceptions show where they came
+    ''' Passed with the method name to LANVOVEXError so that wrapped exceptions show where they came
     ''' from.
     ''' </summary>
     Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bTrnVatPayment"
@@ -261,7 +261,7 @@ Public Class bTrnVatPayment
                 Me.Status = IIf(IsDBNull(.Rows(0)("Status")), 0, .Rows(0)("Status"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -299,7 +299,7 @@ Public Class bTrnVatPayment
                 .Rows(0)("Status") = IIf(Me.Status = 0, DBNull.Value, Me.Status)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -322,7 +322,7 @@ Public Class bTrnVatPayment
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             lgData = Nothing
         End Try
@@ -334,7 +334,7 @@ Public Class bTrnVatPayment
             lgData = New dTrnVATPayment
             Return lgData.GetVATPaymentSummary(pStDt, pEndDt)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetVATPaymentSummary", gModuleName)
+            Throw LANVOVEXError(ex, "GetVATPaymentSummary", gModuleName)
         Finally
             lgData = Nothing
         End Try
@@ -364,7 +364,7 @@ Public Class bTrnVatPayment
             FillRs()
             Return lgData.InsertUpdateRecord(rsMain)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             lgData = Nothing
         End Try
@@ -375,7 +375,7 @@ Public Class bTrnVatPayment
             lgData = New dTrnVATPayment
             Return lgData.GetListForDatenBranch(PDate, pBranchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForDatenBranch", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForDatenBranch", gModuleName)
         Finally
             lgData = Nothing
         End Try
@@ -387,7 +387,7 @@ Public Class bTrnVatPayment
             lgData = New dTrnVATPayment
             Return lgData.GetList()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             lgData = Nothing
         End Try
@@ -480,7 +480,7 @@ Public Class bTrnVatPayment
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "PostAcEntryforVATGovPay", gModuleName)
+            Throw LANVOVEXError(ex, "PostAcEntryforVATGovPay", gModuleName)
         End Try
     End Function
 
@@ -507,7 +507,7 @@ Public Class bTrnVatPayment
                                        Me.PaymentBranch, Me.PaymentRemarks, _
                                        Me.PaymentOpr, Me.DailyAuto, 0, Me.PaymentMode, branchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsUpdPayToGov", gModuleName)
+            Throw LANVOVEXError(ex, "InsUpdPayToGov", gModuleName)
         Finally
             lgData = Nothing
         End Try
@@ -519,7 +519,7 @@ Public Class bTrnVatPayment
             lgData = New dTrnVATPayment
             Return lgData.GetListForPayment(lgBranchCode, pStartDate, pEndDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForPayment", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForPayment", gModuleName)
         Finally
             lgData = Nothing
         End Try
@@ -534,7 +534,7 @@ Public Class bTrnVatPayment
             lgData = New dTrnVATPayment
             Return lgData.GetListForPayToGovAuto(pBranchCode, pSpr)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForPayToGovAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForPayToGovAuto", gModuleName)
         Finally
             lgData = Nothing
         End Try

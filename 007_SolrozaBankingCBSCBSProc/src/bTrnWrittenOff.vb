@@ -499,7 +499,7 @@ Partial Public Class bTrnWrittenOff
             End If
             objTrn = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -528,7 +528,7 @@ Partial Public Class bTrnWrittenOff
             ' including the Auto it assigned.
             If InsertUpdateRecord = True Then FillProperties()
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -537,7 +537,7 @@ Partial Public Class bTrnWrittenOff
             Dim objTrnWrittenOff As New dTrnWrittenOff
             GetListForAutho = objTrnWrittenOff.GetListForAutho(pBranchCode, pSpr, pIsForSilentAdd)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForAutho", g_modName)
+            Throw LANVOVEXError(ex, "GetListForAutho", g_modName)
         End Try
     End Function
 
@@ -546,7 +546,7 @@ Partial Public Class bTrnWrittenOff
             Dim objTrnWrittenOff As New dTrnWrittenOff
             GetListForWrittenBack = objTrnWrittenOff.GetListForWrittenBack(dblAcno, TrnDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForWrittenBack", g_modName)
+            Throw LANVOVEXError(ex, "GetListForWrittenBack", g_modName)
         End Try
     End Function
 
@@ -850,7 +850,7 @@ Partial Public Class bTrnWrittenOff
             IsPassed = Me.InsertUpdateRecord(DataUpdateEnum.UpdateData)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Pass", g_modName)
+            Throw LANVOVEXError(ex, "Pass", g_modName)
         Finally
             ' Finally also runs after the early Return statements inside Try.
             If Not objAct Is Nothing Then
@@ -1441,7 +1441,7 @@ Partial Public Class bTrnWrittenOff
             IsPassed = Me.InsertUpdateRecord(DataUpdateEnum.UpdateData)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PassWaive", g_modName)
+            Throw LANVOVEXError(ex, "PassWaive", g_modName)
         Finally
             If Not objAct Is Nothing Then
                 objAct.Dispose()
@@ -1488,7 +1488,7 @@ Partial Public Class bTrnWrittenOff
 
             IsPassed = Me.InsertUpdateRecord(DataUpdateEnum.UpdateData)
         Catch ex As Exception
-            Throw VSTLError(ex, "Reject", g_modName)
+            Throw LANVOVEXError(ex, "Reject", g_modName)
         End Try
 
         Return IsPassed
@@ -1583,7 +1583,7 @@ Partial Public Class bTrnWrittenOff
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PassSilentReversal", g_modName)
+            Throw LANVOVEXError(ex, "PassSilentReversal", g_modName)
         Finally
             If Not objAct Is Nothing Then
                 objAct.Dispose()
@@ -1658,7 +1658,7 @@ Partial Public Class bTrnWrittenOff
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PassSilentUpdation", g_modName)
+            Throw LANVOVEXError(ex, "PassSilentUpdation", g_modName)
         Finally
             If Not objAct Is Nothing Then
                 objAct.Dispose()

@@ -5,7 +5,7 @@ Partial Public Class bUsers
     Implements IDisposable
 
     ''' <summary>
-    ''' This name is passed to VSTLError so that wrapped errors show which module raised them.
+    ''' This name is passed to LANVOVEXError so that wrapped errors show which module raised them.
     ''' </summary>
     Private Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bUsers"
 
@@ -21,7 +21,7 @@ Partial Public Class bUsers
         Catch ex As Exception
             ' The error is wrapped with the method name and g_modName, and the wrapped error is
             ' thrown to the caller.
-            Throw VSTLError(ex, "GetListUser", g_modName)
+            Throw LANVOVEXError(ex, "GetListUser", g_modName)
         End Try
     End Function
 
@@ -104,7 +104,7 @@ Partial Public Class bUsers
                 End With
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 

@@ -115,7 +115,7 @@ Partial Public Class bUsers
             rsTemp = objUsers.GetRecord(0, UserQry)
             GetUserDefinedList = rsTemp
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUserDefinedList", g_modName)
+            Throw LANVOVEXError(ex, "GetUserDefinedList", g_modName)
         Finally
             objUsers = Nothing
         End Try
@@ -131,7 +131,7 @@ Partial Public Class bUsers
         Try
             CheckDuplicate = objUsers.CheckDuplicate(UserInitial, HolderName)
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckDuplicate", g_modName)
+            Throw LANVOVEXError(ex, "CheckDuplicate", g_modName)
         Finally
             objUsers = Nothing
         End Try
@@ -268,7 +268,7 @@ Partial Public Class bUsers
             End If
         Catch ex As Exception
             ' A failure inside any check surfaces as a wrapped exception, not as a False result.
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
         Finally
             rsTemp = Nothing
         End Try

@@ -144,7 +144,7 @@ Partial Public Class bUsers
             Exit Function
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "Pass", g_modName)
+            Throw basGen.LANVOVEXError(ex, "Pass", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -210,7 +210,7 @@ Partial Public Class bUsers
             Exit Function
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "Reject", g_modName)
+            Throw basGen.LANVOVEXError(ex, "Reject", g_modName)
         End Try
     End Function
     Public Function GetBranchName(ByVal iBranchId As Integer) As String
@@ -227,7 +227,7 @@ Partial Public Class bUsers
 
             GetBranchName = strBranchName
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "GetBranchName", g_modName)
+            Throw basGen.LANVOVEXError(ex, "GetBranchName", g_modName)
         Finally
             oBank = Nothing
         End Try
@@ -346,7 +346,7 @@ Partial Public Class bUsers
                 Find = False
             End If
         Catch e As Exception
-            Throw basGen.VSTLError(e, "Find", g_modName)
+            Throw basGen.LANVOVEXError(e, "Find", g_modName)
         End Try
     End Function
 
@@ -369,7 +369,7 @@ Partial Public Class bUsers
             End If
             Return rsGen
         Catch e As Exception
-            Throw basGen.VSTLError(e, "GetList", g_modName)
+            Throw basGen.LANVOVEXError(e, "GetList", g_modName)
         Finally
             db = Nothing
         End Try
@@ -381,7 +381,7 @@ Partial Public Class bUsers
             Dim db As New iCBSData.dUsers
             Return db.GetListOfAllFields("")
         Catch e As Exception
-            Throw basGen.VSTLError(e, "GetListOfAllFields", g_modName)
+            Throw basGen.LANVOVEXError(e, "GetListOfAllFields", g_modName)
         End Try
     End Function
 #Region "Function AllowRun..."
@@ -420,7 +420,7 @@ Partial Public Class bUsers
                         ' 1-based position. For example, with UserRights "1010", level 2 reads
                         ' "0" and is refused, while level 3 reads "1" and is allowed. A level
                         ' past the end gives "" and Val gives 0, so it is refused. A negative
-                        ' level makes Mid throw, and the error is rethrown through VSTLError.
+                        ' level makes Mid throw, and the error is rethrown through LANVOVEXError.
                         rights = Val(Mid(oOptionList.UserRights, pUserLevel, 1))
                         If rights = 0 Then
                             'User level disallows
@@ -447,7 +447,7 @@ Partial Public Class bUsers
                 End If
             End If
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "AllowRun", g_modName)
+            Throw basGen.LANVOVEXError(ex, "AllowRun", g_modName)
         End Try
     End Function
 
@@ -582,7 +582,7 @@ Partial Public Class bUsers
                 End If
             End If
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "IsFunctionValid", g_modName)
+            Throw basGen.LANVOVEXError(ex, "IsFunctionValid", g_modName)
         Finally
             Trml = Nothing
             Mdl = Nothing

@@ -48,7 +48,7 @@ Partial Public Class bUsers
             ' means no compared setting differed.
             blnRecordChanged = False
             ' All stored values come from the first row of rsMain, so the table must hold at least
-            ' one row. An empty table throws here, and the error is rethrown through VSTLError.
+            ' one row. An empty table throws here, and the error is rethrown through LANVOVEXError.
             With rsMain
                 ' A stored DBNull is read as "" for text and 0 for numbers. A setting that goes
                 ' from null to empty or zero therefore compares equal and is not recorded. IIf
@@ -56,7 +56,7 @@ Partial Public Class bUsers
                 vAlphaCode = IIf(IsDBNull(.Rows(0)("AlphaCode")), "", .Rows(0)("AlphaCode"))
                 ' BranchCode is read without a DBNull default, so the stored row must hold a
                 ' value. Otherwise the Integer conversion throws and the error is rethrown through
-                ' VSTLError. DueDate has the same requirement at its CDate comparison.
+                ' LANVOVEXError. DueDate has the same requirement at its CDate comparison.
                 vBranchCode = .Rows(0)("BranchCode")
                 vName = IIf(IsDBNull(.Rows(0)("Name")), "", .Rows(0)("Name"))
                 vDesignation = IIf(IsDBNull(.Rows(0)("Designation")), "", .Rows(0)("Designation"))
@@ -485,7 +485,7 @@ Partial Public Class bUsers
             ' Any exception raised outside the inner Try blocks is wrapped with the method name
             ' and g_modName and rethrown, so the caller sees the failure. Entries added before the
             ' failure are not removed here.
-            Throw VSTLError(ex, "RecordChanges", g_modName)
+            Throw LANVOVEXError(ex, "RecordChanges", g_modName)
         End Try
     End Sub
 

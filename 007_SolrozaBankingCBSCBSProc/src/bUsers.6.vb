@@ -56,7 +56,7 @@ Partial Public Class bUsers
             End If
 
         Catch exp As Exception
-            Throw VSTLError(exp, "AddInPasswordHistory", g_modName)
+            Throw LANVOVEXError(exp, "AddInPasswordHistory", g_modName)
         Finally
             dUsers = Nothing
         End Try
@@ -108,7 +108,7 @@ Partial Public Class bUsers
             Return dUsers.InsertUpdateRecord(rsMain)
 
         Catch exp As Exception
-            Throw VSTLError(exp, "GenerateBranchAdminUser", g_modName)
+            Throw LANVOVEXError(exp, "GenerateBranchAdminUser", g_modName)
         Finally
             dUsers = Nothing
         End Try
@@ -127,7 +127,7 @@ Partial Public Class bUsers
             Return dtData
 
         Catch exp As Exception
-            Throw VSTLError(exp, "GetTellerGLAcList", g_modName)
+            Throw LANVOVEXError(exp, "GetTellerGLAcList", g_modName)
 
         End Try
 
@@ -146,7 +146,7 @@ Partial Public Class bUsers
             Return dtData
 
         Catch exp As Exception
-            Throw VSTLError(exp, "GetTellerListForHeadCashier", g_modName)
+            Throw LANVOVEXError(exp, "GetTellerListForHeadCashier", g_modName)
 
         Finally
             dUsers = Nothing
@@ -159,7 +159,7 @@ Partial Public Class bUsers
         Try
             Return New dUsers().GetUserListForDashBoard(BranchCode, Indicator, CurrencyCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUserListForDashBoard", "bUsers")
+            Throw LANVOVEXError(ex, "GetUserListForDashBoard", "bUsers")
         End Try
     End Function
 
@@ -173,7 +173,7 @@ Partial Public Class bUsers
             Return dUsers.AddInPasswordResetHistory(pUserAlpha, pUserCode, pWorkingDate, pOpr, pTerminal, pClientIP)
 
         Catch exp As Exception
-            Throw VSTLError(exp, "AddInPasswordResetHistory", g_modName)
+            Throw LANVOVEXError(exp, "AddInPasswordResetHistory", g_modName)
         Finally
             dUsers = Nothing
         End Try
@@ -193,7 +193,7 @@ Partial Public Class bUsers
             Return IsInserted
 
         Catch ex As Exception
-            Throw VSTLError(ex, "AddInUsersDisableHistory", g_modName)
+            Throw LANVOVEXError(ex, "AddInUsersDisableHistory", g_modName)
         End Try
 
     End Function
@@ -211,7 +211,7 @@ Partial Public Class bUsers
             Return dtData
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBranchTellerList", g_modName)
+            Throw LANVOVEXError(ex, "GetBranchTellerList", g_modName)
         End Try
 
     End Function
@@ -228,7 +228,7 @@ Partial Public Class bUsers
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "getUserRecord", g_modName)
+            Throw LANVOVEXError(ex, "getUserRecord", g_modName)
         End Try
     End Function
 
@@ -291,7 +291,7 @@ Partial Public Class bUsers
             End If
 
         Catch exp As Exception
-            Throw VSTLError(exp, "CheckDuplicate", g_modName)
+            Throw LANVOVEXError(exp, "CheckDuplicate", g_modName)
         Finally
             dUsers = Nothing
             If Not rsTemp Is Nothing Then
@@ -310,7 +310,7 @@ Partial Public Class bUsers
             Return dUsers.CheckDuplicateMobileNumber(mMobileNo, mUserId)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckDuplicateMobileNumber", g_modName)
+            Throw LANVOVEXError(ex, "CheckDuplicateMobileNumber", g_modName)
         Finally
             dUsers = Nothing
         End Try
@@ -323,7 +323,7 @@ Partial Public Class bUsers
             Return dUsers.CheckDuplicateDailyAgentCode(mDailyAgentCode, mUserId)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckDuplicateDailyAgentCode", g_modName)
+            Throw LANVOVEXError(ex, "CheckDuplicateDailyAgentCode", g_modName)
         Finally
             dUsers = Nothing
         End Try
@@ -336,7 +336,7 @@ Partial Public Class bUsers
             Return dUsers.IsUserAcInputAllow(mUserId)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UserAcInputAllow", g_modName)
+            Throw LANVOVEXError(ex, "UserAcInputAllow", g_modName)
         Finally
             dUsers = Nothing
         End Try
@@ -346,7 +346,7 @@ Partial Public Class bUsers
         Try
             Return dUsers.UpdateLogoutDetails(UserId)
         Catch exp As Exception
-            Throw VSTLError(exp, "UpdateLogoutDetails", g_modName)
+            Throw LANVOVEXError(exp, "UpdateLogoutDetails", g_modName)
         Finally
             dUsers = Nothing
         End Try
@@ -431,7 +431,7 @@ Public Class bPortalInfo
                 Return False
             End If
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecord", g_modName)
+            Throw LANVOVEXError(exp, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -445,7 +445,7 @@ Public Class bPortalInfo
                 End With
             End If
         Catch exp As Exception
-            Throw VSTLError(exp, "FillProperties", g_modName)
+            Throw LANVOVEXError(exp, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -481,7 +481,7 @@ Public Class bPortalInfo
             Return blnCheck
 
         Catch exp As Exception
-            Throw VSTLError(exp, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(exp, "InsertUpdateRecord", g_modName)
         Finally
             dPortalInfo = Nothing
         End Try
@@ -496,7 +496,7 @@ Public Class bPortalInfo
                 Return False
             End If
         Catch exp As Exception
-            Throw VSTLError(exp, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(exp, "InsertUpdateRecord", g_modName)
         Finally
             dportalInfo = Nothing
         End Try

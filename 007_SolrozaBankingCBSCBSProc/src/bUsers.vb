@@ -778,7 +778,7 @@ Partial Public Class bUsers
                 If mvarDisabled = 1 Then mvarblnValidForTrn = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
     Public Function GetRecordbyAlphacode(ByRef strAlphacode As String) As Boolean
@@ -799,7 +799,7 @@ Partial Public Class bUsers
 
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordbyAlphacode", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordbyAlphacode", g_modName)
         End Try
     End Function
 
@@ -848,7 +848,7 @@ Partial Public Class bUsers
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
 
         Finally
 
@@ -1003,7 +1003,7 @@ Partial Public Class bUsers
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "LoginStatus", g_modName)
+            Throw LANVOVEXError(ex, "LoginStatus", g_modName)
 
         Finally
             rsData = Nothing
@@ -1052,7 +1052,7 @@ Partial Public Class bUsers
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "DoLogout", g_modName)
+            Throw LANVOVEXError(ex, "DoLogout", g_modName)
 
         End Try
     End Function
@@ -1068,7 +1068,7 @@ Partial Public Class bUsers
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "GetListByName(" & Name & ")", g_modName)
+            Throw LANVOVEXError(ex, "GetListByName(" & Name & ")", g_modName)
 
         End Try
     End Function

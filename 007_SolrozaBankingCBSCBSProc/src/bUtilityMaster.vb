@@ -154,7 +154,7 @@ Public Class bUtilityMaster
                 CurrencyCode = IIf(IsDBNull(.Rows(0).Item("CurrencyCode")), "", .Rows(0).Item("CurrencyCode"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -177,7 +177,7 @@ Public Class bUtilityMaster
                 .Rows(0).Item("CurrencyCode") = IIf(CurrencyCode = "", System.DBNull.Value, CurrencyCode)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -202,7 +202,7 @@ Public Class bUtilityMaster
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             objUtilityMaster = Nothing
         End Try
@@ -259,7 +259,7 @@ Public Class bUtilityMaster
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             objUtilityMaster = Nothing
         End Try
@@ -335,7 +335,7 @@ Public Class bUtilityMaster
                 ServiceTypeDescr = gStatisticsDescr(spStatictics.spUProd, ServiceType)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         Finally
             objAccounts = Nothing
         End Try
@@ -347,7 +347,7 @@ Public Class bUtilityMaster
             objUtilityMaster = New dUtilityMaster
             GetListForTrn = objUtilityMaster.GetListForTrn()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForTrn", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForTrn", gModuleName)
         Finally
             objUtilityMaster = Nothing
         End Try
@@ -377,7 +377,7 @@ Public Class bUtilityMaster
             GetChargesPLAcNo = objUtilityMaster.GetChargesPLAcNo(pAcNo)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             objUtilityMaster = Nothing
         End Try
@@ -455,7 +455,7 @@ Public Class bUtilityMaster
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
     End Sub
 

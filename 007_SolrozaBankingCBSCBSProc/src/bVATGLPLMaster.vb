@@ -200,7 +200,7 @@ Public Class bVATGLPLMaster
 
     ''' <summary>
     ''' Copies Rows(0) into the properties, reading DBNull as 0 or an empty string. Rows(0) must
-    ''' exist; an empty table throws, and the error is wrapped by VSTLError.
+    ''' exist; an empty table throws, and the error is wrapped by LANVOVEXError.
     ''' </summary>
     Private Sub FillProperties()
         Dim rsMain As DataTable = Me.rsMain
@@ -222,7 +222,7 @@ Public Class bVATGLPLMaster
             VATFromDate = IIf(IsDate(rsMain.Rows(0)("VATFromDate")), rsMain.Rows(0)("VATFromDate"), "")
             VATToDate = IIf(IsDate(rsMain.Rows(0)("VATToDate")), rsMain.Rows(0)("VATToDate"), "")
         Catch exp As Exception
-            Throw VSTLError(exp, "FillProperties", gModuleName)
+            Throw LANVOVEXError(exp, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -251,7 +251,7 @@ Public Class bVATGLPLMaster
             rsMain.Rows(0)("VATFromDate") = IIf(IsDate(VATFromDate), VATFromDate, DBNull.Value)
             rsMain.Rows(0)("VATToDate") = IIf(IsDate(VATToDate), VATToDate, DBNull.Value)
         Catch exp As Exception
-            Throw VSTLError(exp, "FillRs", gModuleName)
+            Throw LANVOVEXError(exp, "FillRs", gModuleName)
         End Try
     End Sub
     Private Sub SaveAll()
@@ -281,7 +281,7 @@ Public Class bVATGLPLMaster
             End If
             GoTo ExitProc
         Catch exp As Exception
-            Throw VSTLError(exp, "GetRecord", gModuleName)
+            Throw LANVOVEXError(exp, "GetRecord", gModuleName)
         Finally
             ds = Nothing
             objpattern = Nothing
@@ -297,7 +297,7 @@ ExitProc:
             GetListForReport = ds.GetListForReport
             GoTo ExitProc
         Catch exp As Exception
-            Throw VSTLError(exp, "GetListForReport", gModuleName)
+            Throw LANVOVEXError(exp, "GetListForReport", gModuleName)
         Finally
             ds = Nothing
         End Try
@@ -314,7 +314,7 @@ ExitProc:
             GetListOfAc = ds.GetListOfAc()
             GoTo ExitProc
         Catch exp As Exception
-            Throw VSTLError(exp, "GetListOfAc", gModuleName)
+            Throw LANVOVEXError(exp, "GetListOfAc", gModuleName)
         Finally
             ds = Nothing
         End Try
@@ -387,7 +387,7 @@ ExitProc:
             InsertUpdateRecord = ExeSuccess
             GoTo ExitLine
         Catch exp As Exception
-            Throw VSTLError(exp, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(exp, "InsertUpdateRecord", gModuleName)
         Finally
             ds = Nothing
         End Try
@@ -425,7 +425,7 @@ ExitLine:
             End If
             GoTo ExitProc
         Catch exp As Exception
-            Throw VSTLError(exp, "PassReject", gModuleName)
+            Throw LANVOVEXError(exp, "PassReject", gModuleName)
         Finally
         End Try
 ExitProc:
@@ -500,7 +500,7 @@ ExitProc:
             End If
             GoTo ExitLine
         Catch exp As Exception
-            Throw VSTLError(exp, "IsValid", gModuleName)
+            Throw LANVOVEXError(exp, "IsValid", gModuleName)
         Finally
             objAccount = Nothing
             objPattern = Nothing
@@ -548,7 +548,7 @@ ExitLine:
             End If
             GoTo ExitProc
         Catch exp As Exception
-            Throw VSTLError(exp, "GetVATAmount", gModuleName)
+            Throw LANVOVEXError(exp, "GetVATAmount", gModuleName)
         Finally
             rsTmp = Nothing
             objTDS = Nothing
@@ -564,7 +564,7 @@ ExitProc:
             GetNetAmountInAcBetweenDate = ds.GetNetAmountInAcBetweenDate(pGLPLAcNo, pFromDate, pToDate)
             GoTo ExitProc
         Catch exp As Exception
-            Throw VSTLError(exp, "GetNetAmountInAcBetweenDate", gModuleName)
+            Throw LANVOVEXError(exp, "GetNetAmountInAcBetweenDate", gModuleName)
         Finally
             ds = Nothing
         End Try
@@ -661,7 +661,7 @@ ExitProc:
             CalculateVAT = rsTmp
             GoTo ExitProc
         Catch exp As Exception
-            Throw VSTLError(exp, "CalculateVAT", gModuleName)
+            Throw LANVOVEXError(exp, "CalculateVAT", gModuleName)
         Finally
             ds = Nothing
             rsTmp = Nothing
@@ -727,7 +727,7 @@ ExitProc:
             Next
             Return True
         Catch exp As Exception
-            Throw VSTLError(exp, "ApplyVAT", gModuleName)
+            Throw LANVOVEXError(exp, "ApplyVAT", gModuleName)
         Finally
             objVatPayment = Nothing
             DailyTrans = Nothing
@@ -804,7 +804,7 @@ ExitProc:
             End If
             rsTemp = Nothing
         Catch exp As Exception
-            Throw VSTLError(exp, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(exp, "RecordChanges", gModuleName)
         End Try
     End Sub
 End Class

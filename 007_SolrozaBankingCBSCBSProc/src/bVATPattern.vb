@@ -158,7 +158,7 @@ Partial Public Class bVATPattern
     Private Sub FillProperties()
         Try
             ' Reads only the first row and needs at least one; with none, the error is wrapped by
-            ' VSTLError. NULL columns become 0 or "", and the dates stay DBNull.Value.
+            ' LANVOVEXError. NULL columns become 0 or "", and the dates stay DBNull.Value.
             With rsMain
                 AutoID = IIf(IsDBNull(.Rows(0).Item("Auto")), 0, .Rows(0).Item("Auto"))
                 PatternNo = IIf(IsDBNull(.Rows(0).Item("PatternNo")), "", .Rows(0).Item("PatternNo"))
@@ -175,7 +175,7 @@ Partial Public Class bVATPattern
                 AuthoriseNode = IIf(IsDBNull(.Rows(0).Item("AuthoriseNode")), 0, .Rows(0).Item("AuthoriseNode"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     Private Sub FillRs()
@@ -199,13 +199,13 @@ Partial Public Class bVATPattern
                 .Rows(0).Item("AuthoriseNode") = IIf(AuthoriseNode = 0, DBNull.Value, AuthoriseNode)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     Private Sub SaveAll()
         Try
         Catch ex As Exception
-            Throw VSTLError(ex, "SaveAll", gModuleName)
+            Throw LANVOVEXError(ex, "SaveAll", gModuleName)
         End Try
     End Sub
     Public Function GetRecord(ByVal pintAuto As Short) As Boolean
@@ -220,7 +220,7 @@ Partial Public Class bVATPattern
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByRef UpdateMode As DataUpdateEnum) As Boolean
@@ -258,7 +258,7 @@ Partial Public Class bVATPattern
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -324,7 +324,7 @@ Partial Public Class bVATPattern
                 UpdateDateAndRateChange = True
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateDateAndRateChange", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateDateAndRateChange", gModuleName)
         End Try
     End Function
     Public Function GetValidPatternList(ByVal vrWorkingDate As Object) As DataTable
@@ -333,7 +333,7 @@ Partial Public Class bVATPattern
                 GetValidPatternList = .GetValidPatternList(vrWorkingDate)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "GetValidPatternList", gModuleName)
+            Throw LANVOVEXError(ex, "GetValidPatternList", gModuleName)
         End Try
     End Function
 
@@ -343,7 +343,7 @@ Partial Public Class bVATPattern
                 GetList = .GetList()
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
     Public Function GetListForPatternNo(ByVal pPatternNo As String) As DataTable
@@ -352,7 +352,7 @@ Partial Public Class bVATPattern
                 GetListForPatternNo = .GetListForPatternNo(pPatternNo)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForPatternNo", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForPatternNo", gModuleName)
         End Try
     End Function
     Public Function GetValidRecForPatNoDate(ByVal pPatternNo As String, ByVal pEffDate As Object) As Boolean
@@ -372,7 +372,7 @@ Partial Public Class bVATPattern
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "GetValidRecForPatNoDate", gModuleName)
+            Throw LANVOVEXError(ex, "GetValidRecForPatNoDate", gModuleName)
         End Try
     End Function
     Public Function IsValid() As Boolean
@@ -383,7 +383,7 @@ Partial Public Class bVATPattern
             If IsRecordExisting(pPatternNo, EnumExistOrDuplicate.DUPLICATECHECK) Then Return True
             Return False
         Catch ex As Exception
-            Throw VSTLError(ex, "IsDuplicate", gModuleName)
+            Throw LANVOVEXError(ex, "IsDuplicate", gModuleName)
         End Try
     End Function
     Public Function IsExisting(ByVal pPatternNo As String) As Boolean
@@ -391,7 +391,7 @@ Partial Public Class bVATPattern
             If IsRecordExisting(pPatternNo, EnumExistOrDuplicate.DUPLICATECHECK) Then Return True
             Return False
         Catch ex As Exception
-            Throw VSTLError(ex, "IsExisting", gModuleName)
+            Throw LANVOVEXError(ex, "IsExisting", gModuleName)
         End Try
     End Function
 
@@ -404,7 +404,7 @@ Partial Public Class bVATPattern
                 Return True
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "IsRecordExisting", gModuleName)
+            Throw LANVOVEXError(ex, "IsRecordExisting", gModuleName)
         End Try
     End Function
 
@@ -499,7 +499,7 @@ Partial Public Class bVATPattern
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         Finally
             ' Runs even on failure, so each call starts with a new bChangeHistory unless the
             ' caller assigns objHist again.

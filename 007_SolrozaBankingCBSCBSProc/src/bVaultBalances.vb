@@ -10,7 +10,7 @@ Public Class bVaultBalances
     Inherits BusinessCommon
 
     ''' <summary>
-    ''' Passed to VSTLError so rethrown errors carry this class name.
+    ''' Passed to LANVOVEXError so rethrown errors carry this class name.
     ''' </summary>
     Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bVaultBalances"
 
@@ -624,7 +624,7 @@ Public Class bVaultBalances
             If rsMain.Rows.Count = 0 Then Exit Sub
             FillProperties(rsMain.Rows(0))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -638,7 +638,7 @@ Public Class bVaultBalances
             If IsNothing(dr) Then Exit Sub
 
             ' There is no null check on the key: a null VaultCode fails the Integer conversion
-            ' and the error is rethrown through VSTLError.
+            ' and the error is rethrown through LANVOVEXError.
             mvarVaultCode = dr("VaultCode")
             ' Null handling of the date columns is left to GetDateFromDB.
             mvarBalanceDate = GetDateFromDB(dr("BalanceDate"))
@@ -703,7 +703,7 @@ Public Class bVaultBalances
             If dr.IsNull("PCoin10") Then : mvarPCoin10 = 0 : Else : mvarPCoin10 = Convert.ToInt32(CDec(dr("PCoin10"))) : End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
 
     End Sub
@@ -718,7 +718,7 @@ Public Class bVaultBalances
             If rsMain.Rows.Count = 0 Then Exit Sub
             FillRs(rsMain.Rows(0))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -793,7 +793,7 @@ Public Class bVaultBalances
             If mvarPCoin10 = 0 Then : dr("PCoin10") = DBNull.Value : Else : dr("PCoin10") = mvarPCoin10 : End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
 
     End Sub
@@ -832,7 +832,7 @@ Public Class bVaultBalances
             mvarVaultBaseType = VaultMaster.VaultBaseType
             mvarVaultType = VaultMaster.VaultType
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
 
     End Function
@@ -858,12 +858,12 @@ Public Class bVaultBalances
 
             FillRs()
             ' The Boolean result comes straight from the data layer; exceptions are rethrown
-            ' through VSTLError rather than returned as False.
+            ' through LANVOVEXError rather than returned as False.
             InsertUpdateRecord = objData.InsertUpdateRecord(rsMain)
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 
         End Try
 

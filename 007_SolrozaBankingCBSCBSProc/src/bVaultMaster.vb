@@ -234,7 +234,7 @@ Public Class bVaultMaster
                 OperationOpr = IIf(IsDBNull(rsRow("OperationOpr")), 0, rsRow("OperationOpr"))
                 OperationSpr = IIf(IsDBNull(rsRow("OperationSpr")), 0, rsRow("OperationSpr"))
             Catch ex As Exception
-                Throw VSTLError(ex, "FillProperties", gModuleName)
+                Throw LANVOVEXError(ex, "FillProperties", gModuleName)
             End Try
         End If
     End Sub
@@ -268,7 +268,7 @@ Public Class bVaultMaster
             rsRow("OperationOpr") = IIf(OperationOpr = 0, 0, OperationOpr)
             rsRow("OperationSpr") = IIf(OperationSpr = 0, 0, OperationSpr)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -286,7 +286,7 @@ Public Class bVaultMaster
             FillProperties()
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -317,7 +317,7 @@ Public Class bVaultMaster
                 FillProperties()
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -401,7 +401,7 @@ Public Class bVaultMaster
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
     End Sub
 
@@ -410,7 +410,7 @@ Public Class bVaultMaster
         Try
             GetList = objData.GetList()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 
@@ -443,7 +443,7 @@ Public Class bVaultMaster
                 IsValid = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         End Try
     End Function
 
@@ -452,7 +452,7 @@ Public Class bVaultMaster
         Try
             GetListForVaultTransfer = (New dVaultMaster).GetListForVaultTransfer(pCurrencyCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForVaultTransfer", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForVaultTransfer", gModuleName)
         End Try
     End Function
     Public Function GetListForHCReceviePayment(ByVal pCurrencyCode As String, ByVal pBranchCode As Integer) As DataTable
@@ -460,7 +460,7 @@ Public Class bVaultMaster
         Try
             GetListForHCReceviePayment = (New dVaultMaster).GetListForHCReceviePayment(pCurrencyCode, pBranchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForHCReceviePayment", gModuleName)
+            Throw LANVOVEXError(ex, "GetListForHCReceviePayment", gModuleName)
         End Try
     End Function
     Public Function GetCurrWiseVaultBalances() As DataTable
@@ -468,7 +468,7 @@ Public Class bVaultMaster
         Try
             GetCurrWiseVaultBalances = objData.GetCurrWiseVaultBalances
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCurrWiseVaultBalances", gModuleName)
+            Throw LANVOVEXError(ex, "GetCurrWiseVaultBalances", gModuleName)
         End Try
     End Function
 
@@ -477,7 +477,7 @@ Public Class bVaultMaster
         Try
             GetCurrWiseVaultBalances = objData.GetCurrWiseVaultBalances(pBranchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCurrWiseVaultBalances", gModuleName)
+            Throw LANVOVEXError(ex, "GetCurrWiseVaultBalances", gModuleName)
         End Try
     End Function
 
@@ -486,7 +486,7 @@ Public Class bVaultMaster
         Try
             GetBaseTypeWiseVaultBalances = objData.GetBaseTypeWiseVaultBalances(pCurrencyCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBaseTypeWiseVaultBalances", gModuleName)
+            Throw LANVOVEXError(ex, "GetBaseTypeWiseVaultBalances", gModuleName)
         End Try
     End Function
 
@@ -495,7 +495,7 @@ Public Class bVaultMaster
         Try
             GetBaseTypeWiseVaultBalances = objData.GetBaseTypeWiseVaultBalances(pCurrencyCode, pBranchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBaseTypeWiseVaultBalances", gModuleName)
+            Throw LANVOVEXError(ex, "GetBaseTypeWiseVaultBalances", gModuleName)
         End Try
     End Function
 
@@ -504,7 +504,7 @@ Public Class bVaultMaster
         Try
             GetBaseTypeAndCurrWiseVaultBalances = objData.GetBaseTypeAndCurrWiseVaultBalances(pVaultBaseType, pCurrencyCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBaseTypeAndCurrWiseVaultBalances", gModuleName)
+            Throw LANVOVEXError(ex, "GetBaseTypeAndCurrWiseVaultBalances", gModuleName)
         End Try
     End Function
 
@@ -513,7 +513,7 @@ Public Class bVaultMaster
         Try
             GetBaseTypeAndCurrWiseVaultBalances = objData.GetBaseTypeAndCurrWiseVaultBalances(pVaultBaseType, pCurrencyCode, pBranchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBaseTypeAndCurrWiseVaultBalances", gModuleName)
+            Throw LANVOVEXError(ex, "GetBaseTypeAndCurrWiseVaultBalances", gModuleName)
         End Try
     End Function
 
@@ -522,7 +522,7 @@ Public Class bVaultMaster
         Try
             GetHOVaultBalancesView = objData.GetHOVaultBalancesView
         Catch ex As Exception
-            Throw VSTLError(ex, "GetHOVaultBalancesView", gModuleName)
+            Throw LANVOVEXError(ex, "GetHOVaultBalancesView", gModuleName)
         End Try
     End Function
 
@@ -531,7 +531,7 @@ Public Class bVaultMaster
         Try
             GetBranchVaultBalancesView = objData.GetBranchVaultBalancesView(pBranchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBranchVaultBalancesView", gModuleName)
+            Throw LANVOVEXError(ex, "GetBranchVaultBalancesView", gModuleName)
         End Try
     End Function
     Public Function GetList(ByVal pBranchCode As Integer, ByVal pCurrencyCode As String) As DataTable
@@ -539,7 +539,7 @@ Public Class bVaultMaster
         Try
             GetList = objData.GetList(pBranchCode, pCurrencyCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 
@@ -614,7 +614,7 @@ Public Class bVaultMaster
 
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "Pass", gModuleName)
+            Throw LANVOVEXError(ex, "Pass", gModuleName)
         Finally
             objVaultMaster = Nothing
         End Try
@@ -650,7 +650,7 @@ Public Class bVaultMaster
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "Reject", gModuleName)
+            Throw LANVOVEXError(ex, "Reject", gModuleName)
         Finally
             objCityMaster = Nothing
         End Try
@@ -662,7 +662,7 @@ Public Class bVaultMaster
 
             GetVaultOprList = objData.GetVaultOprList(pBranchCode, pCurrencyCode, oprMode, False)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetVaultOprList", gModuleName)
+            Throw LANVOVEXError(ex, "GetVaultOprList", gModuleName)
         End Try
     End Function
 

@@ -453,7 +453,7 @@ Partial Public Class bVaultTransactions
 
             FillProperties(rsMain.Rows(0))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -511,7 +511,7 @@ Partial Public Class bVaultTransactions
             If dr.IsNull("C99") Then mvarC99 = 0 Else mvarC99 = dr("C99")
             If dr.IsNull("IsReversed") Then mvarIsReversed = 0 Else mvarIsReversed = CInt(dr("IsReversed"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -522,7 +522,7 @@ Partial Public Class bVaultTransactions
 
             FillRs(rsMain.Rows(0))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -570,14 +570,14 @@ Partial Public Class bVaultTransactions
             If mvarToVaultCode <= 0 Then dr("ToVaultCode") = DBNull.Value Else dr("ToVaultCode") = mvarToVaultCode
             If mvarRecdByVault <= 0 Then dr("RecdByVault") = DBNull.Value Else dr("RecdByVault") = mvarRecdByVault
             ' CurrencyCode is stored upper-cased. A Nothing value throws here and is rethrown
-            ' through VSTLError.
+            ' through LANVOVEXError.
             dr("CurrencyCode") = mvarCurrencyCode.ToUpper
             dr("CurrencyRate") = mvarCurrencyRate
             dr("CurrencyAmount") = mvarCurrencyAmount
             If mvarC99 = 0 Then dr("C99") = DBNull.Value Else dr("C99") = mvarC99
             If mvarIsReversed = 0 Then dr("IsReversed") = DBNull.Value Else dr("IsReversed") = mvarIsReversed
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -598,7 +598,7 @@ Partial Public Class bVaultTransactions
 
             GetRecord = FunctionReturnValue
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function GetRecordByScrollID(ByVal pScrollId As Integer, ByVal pTrnDate As Date) As Boolean
@@ -615,7 +615,7 @@ Partial Public Class bVaultTransactions
 
             GetRecordByScrollID = FunctionReturnValue
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByScrollID", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByScrollID", gModuleName)
         End Try
     End Function
     Public Function GetRecordByDailyAuto(ByVal pDailyAutoNo As Integer, ByVal pTrnDate As Date, ByVal pBranchId As Integer) As Boolean
@@ -632,7 +632,7 @@ Partial Public Class bVaultTransactions
 
             GetRecordByDailyAuto = FunctionReturnValue
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByDailyAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByDailyAuto", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -722,7 +722,7 @@ Partial Public Class bVaultTransactions
 
             UpdateVaultBalances = FunctionReturnValue
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateVaultBalances", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateVaultBalances", gModuleName)
         End Try
     End Function
 
@@ -755,7 +755,7 @@ Partial Public Class bVaultTransactions
             dnUpdateCoin5 = mvarCoin5
             dnUpdateCoin10 = mvarCoin10
         Catch ex As Exception
-            Throw VSTLError(ex, "FillDenominationValues", gModuleName)
+            Throw LANVOVEXError(ex, "FillDenominationValues", gModuleName)
         End Try
     End Sub
     ''' <summary>
@@ -803,7 +803,7 @@ Partial Public Class bVaultTransactions
                         lblnRecordExists = MyDailyTrn.InsertUpdateRecord(DataUpdateEnum.Insert)
                         With rsDailyTrn
                             ' The vault row is reread by Auto, date and branch. Rows(0) throws if
-                            ' that row is missing, and the error is rethrown through VSTLError
+                            ' that row is missing, and the error is rethrown through LANVOVEXError
                             ' below. The value returned is the result of this save, not of the
                             ' daily insert.
                             rsDailyTrn = objData.GetRecord(mvarAutoNo, mvarTrnDate, mvarBranchCode)
@@ -828,7 +828,7 @@ Partial Public Class bVaultTransactions
             UpdateDailyTransactions = lblnRecordExists
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateDailyTransactions", gModuleName)
+            Throw LANVOVEXError(ex, "UpdateDailyTransactions", gModuleName)
         End Try
     End Function
 
@@ -956,7 +956,7 @@ Partial Public Class bVaultTransactions
             InsertUpdateRecord = FunctionReturnValue
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -976,7 +976,7 @@ Partial Public Class bVaultTransactions
             End If
             UpdateVaultbalanceAuthorised = FunctionReturnValue
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 

@@ -79,7 +79,7 @@ Public Class bVaultType
                     Description = IIf(IsDBNull(.Item("Description")) = True, "", .Item("Description"))
                     LangId = IIf(IsDBNull(.Item("LangId")) = True, "", .Item("LangId"))
                 Catch ex As Exception
-                    Throw VSTLError(ex, "FillProperties", gModuleName)
+                    Throw LANVOVEXError(ex, "FillProperties", gModuleName)
                 End Try
             End With
         End If
@@ -123,7 +123,7 @@ Public Class bVaultType
 
                     End If
                 Catch ex As Exception
-                    Throw VSTLError(ex, "FillRs", gModuleName)
+                    Throw LANVOVEXError(ex, "FillRs", gModuleName)
                 End Try
             End With
         End If
@@ -133,7 +133,7 @@ Public Class bVaultType
         Try
             GetList = objData.GetList(Order)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -150,7 +150,7 @@ Public Class bVaultType
             FillProperties()
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -185,7 +185,7 @@ Public Class bVaultType
                 ADDChangeHistory(CorrectedBranchCode, "VaultType", "VaultType", VaultType, "New VaultType " & VaultType, VaultType, 0, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, VaultType, 0, Nothing, Nothing, 0)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     ''' <summary>
@@ -221,7 +221,7 @@ Public Class bVaultType
                 objCh.AddChanges(CorrectedBranchCode, iBatchID, "VaultType", "LangId", rsMain.Rows(0).Item("LangId").ToString.Trim, "Old LangId : " & rsMain.Rows(0).Item("LangId").ToString.Trim, (LangId & "").Trim, "New LangId: " & (LangId & "").Trim, VaultType, 0, Workingdate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, VaultType, 0, Nothing, Nothing)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
     End Sub
 End Class

@@ -5,7 +5,7 @@ Partial Public Class bVendorMaster
     Inherits BusinessCommon
 
     ''' <summary>
-    ''' Module name passed to VSTLError, so errors raised here say which class they came from.
+    ''' Module name passed to LANVOVEXError, so errors raised here say which class they came from.
     ''' </summary>
     Private Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bVendorMaster"
 
@@ -232,7 +232,7 @@ Partial Public Class bVendorMaster
                 .DefaultTaxPattern = IIf(IsDBNull(rsMain.Rows(0).Item("DefaultTaxPattern")), "", rsMain.Rows(0).Item("DefaultTaxPattern"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         Finally
 
         End Try
@@ -269,7 +269,7 @@ Partial Public Class bVendorMaster
                 dr("DefaultTaxPattern") = IIf(.DefaultTaxPattern = "", System.DBNull.Value, .DefaultTaxPattern)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -292,7 +292,7 @@ Partial Public Class bVendorMaster
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             ' Only drops this reference to the data object, whether or not the load succeeded.
             objData = Nothing
@@ -322,7 +322,7 @@ Partial Public Class bVendorMaster
             ' place by FillRs.
             InsertUpdateRecord = objData.InsertUpdateRecord(rsMain)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             objData = Nothing
         End Try

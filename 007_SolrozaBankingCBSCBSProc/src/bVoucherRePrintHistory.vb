@@ -84,7 +84,7 @@ Public Class bVoucherRePrintHistory
                     EntryNode = IIf(IsDBNull(.Item("EntryNode")) = True, 0, .Item("EntryNode"))
                     EntryTime = GetDateForDB(.Item("EntryTime"))
                 Catch ex As Exception
-                    Throw VSTLError(ex, "FillProperties", gModuleName)
+                    Throw LANVOVEXError(ex, "FillProperties", gModuleName)
                 End Try
             End With
         End If
@@ -104,7 +104,7 @@ Public Class bVoucherRePrintHistory
                 .Item("EntryTime") = GetDateForDB(EntryTime)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
     Public Function GetRecord(ByVal pAuto As Integer) As Boolean
@@ -117,7 +117,7 @@ Public Class bVoucherRePrintHistory
             FillProperties()
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
     Public Function InsertUpdateRecord(ByVal UpdateMode As DataUpdateEnum) As Boolean
@@ -138,7 +138,7 @@ Public Class bVoucherRePrintHistory
                 FillProperties()
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
     Public Function GetList() As DataTable
@@ -146,7 +146,7 @@ Public Class bVoucherRePrintHistory
         Try
             GetList = objData.GetList()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 End Class

@@ -194,7 +194,7 @@ Public Class bWaiveCharges
                 Try
                     ' IIf returns Object, and the conversion to each property type happens at run
                     ' time. A value too large for a Short column such as Status throws and is
-                    ' rethrown through VSTLError.
+                    ' rethrown through LANVOVEXError.
                     Auto = IIf(IsDBNull(.Item("Auto")), 0, .Item("Auto"))
                     Branchcode = IIf(IsDBNull(.Item("Branchcode")), 0, .Item("Branchcode"))
                     Acno = IIf(IsDBNull(.Item("Acno")), 0, .Item("Acno"))
@@ -211,7 +211,7 @@ Public Class bWaiveCharges
                     Status = IIf(IsDBNull(.Item("Status")), 0, .Item("Status"))
                     Authorised = IIf(IsDBNull(.Item("Authorised")), 0, .Item("Authorised"))
                 Catch ex As Exception
-                    Throw VSTLError(ex, "FillProperties", gModuleName)
+                    Throw LANVOVEXError(ex, "FillProperties", gModuleName)
                 End Try
             End With
         End If
@@ -243,7 +243,7 @@ Public Class bWaiveCharges
                 .Item("Authorised") = IIf(Authorised = 0, DBNull.Value, Authorised)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -261,7 +261,7 @@ Public Class bWaiveCharges
             FillProperties()
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -291,7 +291,7 @@ Public Class bWaiveCharges
                 FillProperties()
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
 
         Return blnFlag

@@ -3,7 +3,7 @@ Imports Solroza.Banking.CBS.Enums
 ''' <summary>
 ''' Business object for one transfer row. GetRecord or GetRecordByDailyAutoNo loads the row into the
 ''' properties, and InsertUpdateRecord writes them back, adding a new numbered row when needed.
-''' Every failure is rethrown wrapped by VSTLError with the method and module names.
+''' Every failure is rethrown wrapped by LANVOVEXError with the method and module names.
 ''' </summary>
 Public Class bWesternUnionTrn
     Inherits BusinessCommon
@@ -298,7 +298,7 @@ Public Class bWesternUnionTrn
                 BenfCode = IIf(IsDBNull(.Rows(0).Item("BenfCode")), 0, .Rows(0).Item("BenfCode"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, ProcName, g_modName)
+            Throw LANVOVEXError(ex, ProcName, g_modName)
         End Try
     End Sub
 
@@ -341,7 +341,7 @@ Public Class bWesternUnionTrn
                 dr.Item("BenfCode") = BenfCode
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, ProcName, g_modName)
+            Throw LANVOVEXError(ex, ProcName, g_modName)
         End Try
     End Sub
 
@@ -365,7 +365,7 @@ Public Class bWesternUnionTrn
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, ProcName, g_modName)
+            Throw LANVOVEXError(ex, ProcName, g_modName)
         Finally
             obj = Nothing
         End Try
@@ -398,7 +398,7 @@ Public Class bWesternUnionTrn
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, ProcName, g_modName)
+            Throw LANVOVEXError(ex, ProcName, g_modName)
         Finally
             obj = Nothing
         End Try
@@ -415,7 +415,7 @@ Public Class bWesternUnionTrn
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, ProcName, g_modName)
+            Throw LANVOVEXError(ex, ProcName, g_modName)
         Finally
             obj = Nothing
         End Try
@@ -446,7 +446,7 @@ Public Class bWesternUnionTrn
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, ProcName, g_modName)
+            Throw LANVOVEXError(ex, ProcName, g_modName)
         Finally
             obj = Nothing
         End Try
@@ -480,7 +480,7 @@ Public Class bWesternUnionTrn
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, ProcName, g_modName)
+            Throw LANVOVEXError(ex, ProcName, g_modName)
         End Try
 
     End Function
@@ -509,7 +509,7 @@ Public Class bWesternUnionTrn
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, ProcName, g_modName)
+            Throw LANVOVEXError(ex, ProcName, g_modName)
         End Try
     End Function
 

@@ -78,7 +78,7 @@ Public Class bWorkingHoursTiming
                     StartTime = IIf(IsDBNull(.Item("starttime")), Nothing, .Item("starttime"))
                     EndTime = IIf(IsDBNull(.Item("endtime")), Nothing, .Item("endtime"))
                 Catch ex As Exception
-                    Throw VSTLError(ex, "FillProperties", gModuleName)
+                    Throw LANVOVEXError(ex, "FillProperties", gModuleName)
                 End Try
             End With
         End If
@@ -98,7 +98,7 @@ Public Class bWorkingHoursTiming
                 .Item("EndTime") = EndTime
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -117,7 +117,7 @@ Public Class bWorkingHoursTiming
             FillProperties()
             GetRecord = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -144,7 +144,7 @@ Public Class bWorkingHoursTiming
 
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
 
     End Function
@@ -154,7 +154,7 @@ Public Class bWorkingHoursTiming
         Try
             rsTemp = objData.GetList
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
         Return rsTemp
     End Function

@@ -166,7 +166,7 @@ Public Class bYearwiseBudget
 
     ''' <summary>
     ''' Reads only the first row of rsMain. If rsMain has no rows, the failure is rethrown through
-    ''' VSTLError.
+    ''' LANVOVEXError.
     ''' </summary>
     Private Sub FillProperties()
         Try
@@ -191,7 +191,7 @@ Public Class bYearwiseBudget
                 Me.CorrNode = IIf(IsDBNull(.Rows(0).Item("CorrNode")), 0, .Rows(0).Item("CorrNode"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
 
         End Try
     End Sub
@@ -228,7 +228,7 @@ Public Class bYearwiseBudget
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
 
         End Try
     End Sub
@@ -246,7 +246,7 @@ Public Class bYearwiseBudget
             Return rs
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
 
         Finally
             rs = Nothing
@@ -264,7 +264,7 @@ Public Class bYearwiseBudget
             Return rs
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
 
         Finally
             rs = Nothing
@@ -290,7 +290,7 @@ Public Class bYearwiseBudget
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally
             'closing dbResults object for garbage collection
             m_dbYearwiseBudget = Nothing
@@ -328,7 +328,7 @@ Public Class bYearwiseBudget
             DBAccess = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 
         End Try
     End Function

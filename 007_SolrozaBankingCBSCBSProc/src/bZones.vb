@@ -48,7 +48,7 @@ Public Class bZones
                 Me.Name = IIf(IsDBNull(.Rows(0).Item("Name")), "", .Rows(0).Item("Name"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
 
         End Try
     End Sub
@@ -63,7 +63,7 @@ Public Class bZones
                 .Rows(0).Item("Name") = IIf(Me.Name = "", DBNull.Value, Me.Name)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
 
         End Try
     End Sub
@@ -80,7 +80,7 @@ Public Class bZones
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
 
         Finally
             dDB = Nothing
@@ -111,7 +111,7 @@ Public Class bZones
             Me.FillProperties()
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
 
         Finally
             DBAccess = Nothing
@@ -143,7 +143,7 @@ Public Class bZones
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
 
         End Try
 
@@ -157,7 +157,7 @@ Public Class bZones
             Return dDB.GetList(intListOpt)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
 
         Finally
             dDB = Nothing

@@ -396,7 +396,7 @@ Public Class bbgreceive
 				ReceiveSupervisor = IIf(IsDBNull(.Rows(0).Item("ReceiveSupervisor")), 0, .Rows(0).Item("ReceiveSupervisor"))
 			End With
 		Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
 	End Sub
 	
@@ -448,7 +448,7 @@ Public Class bbgreceive
 				.Rows(0).Item("ReceiveSupervisor") = IIf(ReceiveSupervisor = 0, DBNull.Value, ReceiveSupervisor)
 			End With
 		 Catch ex As Exception
-            Throw VSTLError(ex, "FillRS", gModuleName)
+            Throw LANVOVEXError(ex, "FillRS", gModuleName)
         End Try
 	End Sub
 	
@@ -470,7 +470,7 @@ Public Class bbgreceive
 			objBG = Nothing
 			rsTmp = Nothing
 		Catch ex As Exception
-            Throw VSTLError(ex, "FillRS", gModuleName)
+            Throw LANVOVEXError(ex, "FillRS", gModuleName)
         End Try
 	End Function
 	
@@ -512,7 +512,7 @@ Public Class bbgreceive
 			InsertUpdateRecord = blnReturn
 			
 		Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
 	End Function
 	
@@ -544,7 +544,7 @@ Public Class bbgreceive
 				PassIssue = False
 			End If
 		Catch ex As Exception
-            Throw VSTLError(ex, "PassIssue", gModuleName)
+            Throw LANVOVEXError(ex, "PassIssue", gModuleName)
         End Try
 	End Function
 	
@@ -567,7 +567,7 @@ Public Class bbgreceive
 				ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0028")
 			End If
 		Catch ex As Exception
-            Throw VSTLError(ex, "RejectIssue", gModuleName)
+            Throw LANVOVEXError(ex, "RejectIssue", gModuleName)
         End Try
 	End Function
 	
@@ -606,7 +606,7 @@ Public Class bbgreceive
 				PassReceive = False
 			End If
 		Catch ex As Exception
-            Throw VSTLError(ex, "PassReceive", gModuleName)
+            Throw LANVOVEXError(ex, "PassReceive", gModuleName)
         End Try
 	End Function
 	
@@ -773,7 +773,7 @@ Public Class bbgreceive
 			
 			GenerateVoucherForPartyCredit = blnReturn
 		Catch ex As Exception
-			Throw VSTLError(ex, "GenerateVoucherForPartyCredit", gModuleName)
+			Throw LANVOVEXError(ex, "GenerateVoucherForPartyCredit", gModuleName)
 		End Try
 	End Function
 End Class

@@ -68,7 +68,7 @@ Public Class bcashflowparameter
     Private mvarReceiptPayment As Double
 
     ''' <summary>
-    ''' Module name passed to VSTLError, so every rethrown error carries this class as its source.
+    ''' Module name passed to LANVOVEXError, so every rethrown error carries this class as its source.
     ''' </summary>
     Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bcashflowparameter"
 
@@ -414,11 +414,11 @@ Public Class bcashflowparameter
                 Account4 = IIf(IsDBNull(.Rows(0).Item("Account4")), 0, .Rows(0).Item("Account4"))
                 Account5 = IIf(IsDBNull(.Rows(0).Item("Account5")), 0, .Rows(0).Item("Account5"))
                 ' The implicit conversion to Byte is checked. A stored value such as 300 raises an
-                ' overflow, which is rethrown through VSTLError.
+                ' overflow, which is rethrown through LANVOVEXError.
                 ReceiptPayment = IIf(IsDBNull(.Rows(0).Item("ReceiptPayment")), 0, .Rows(0).Item("ReceiptPayment"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -466,7 +466,7 @@ Public Class bcashflowparameter
                 .Rows(0).Item("DecemberAmt") = DecemberAmt
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -493,7 +493,7 @@ Public Class bcashflowparameter
             ' the properties keep whatever values they held before the call.
             objData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -535,7 +535,7 @@ Public Class bcashflowparameter
             End If
             objData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -551,7 +551,7 @@ Public Class bcashflowparameter
             rsLocal = objData.GetList
             GetList = rsLocal
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         End Try
     End Function
 
@@ -908,7 +908,7 @@ Public Class bcashflowparameter
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", g_modName)
+            Throw LANVOVEXError(ex, "RecordChanges", g_modName)
         End Try
     End Sub
 

@@ -172,7 +172,7 @@ Public Class bcommemoStockReceived
                 Me.Status = IIf(IsDBNull(.Rows(0)("Status")), 0, .Rows(0)("Status"))
             End With
         Catch myError As Exception
-            Throw VSTLError(myError, "FillProperties", gModuleName)
+            Throw LANVOVEXError(myError, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -199,7 +199,7 @@ Public Class bcommemoStockReceived
                 .Rows(0)("Status") = IIf(Me.Status = 0, 0, Me.Status)
             End With
         Catch myError As Exception
-            Throw VSTLError(myError, "FillRs", gModuleName)
+            Throw LANVOVEXError(myError, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -222,7 +222,7 @@ Public Class bcommemoStockReceived
             End If
             dmatMain = Nothing
         Catch myError As Exception
-            Throw VSTLError(myError, "GetRecord", gModuleName)
+            Throw LANVOVEXError(myError, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -252,7 +252,7 @@ Public Class bcommemoStockReceived
             FillProperties()
             dmatmain = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -261,7 +261,7 @@ Public Class bcommemoStockReceived
         Try
             Return dmatMain.GetAutoNo
         Catch myError As Exception
-            Throw VSTLError(myError, "AutoNo", gModuleName)
+            Throw LANVOVEXError(myError, "AutoNo", gModuleName)
         Finally
             dmatMain = Nothing
         End Try
@@ -277,7 +277,7 @@ Public Class bcommemoStockReceived
             rsTmp = dmatMain.GetList
             Return rsTmp
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             rsTmp = Nothing
             dmatMain = Nothing
@@ -297,7 +297,7 @@ Public Class bcommemoStockReceived
             rsTmp = dmatMain.GetListAuthorised(pBranchCode, pSpr)
             Return rsTmp
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             rsTmp = Nothing
             dmatMain = Nothing
@@ -351,7 +351,7 @@ Public Class bcommemoStockReceived
                 strError = "Record Not Found|"
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "Pass", gModuleName)
+            Throw LANVOVEXError(ex, "Pass", gModuleName)
         End Try
     End Function
 
@@ -382,7 +382,7 @@ Public Class bcommemoStockReceived
                 strError = GetBusinessMessage(BusinessResource.CommonResource, "Msg0028") & "|"
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "Reject", gModuleName)
+            Throw LANVOVEXError(ex, "Reject", gModuleName)
         End Try
     End Function
 
@@ -460,7 +460,7 @@ Public Class bcommemoStockReceived
                 End With
                 Return True
             Catch myError As Exception
-                Throw VSTLError(myError, "ApplyServiceTaxLog", gModuleName)
+                Throw LANVOVEXError(myError, "ApplyServiceTaxLog", gModuleName)
             End Try
         Finally
             objTrns = Nothing
@@ -494,7 +494,7 @@ Public Class bcommemoStockReceived
             End With
             Return True
         Catch myError As Exception
-            Throw VSTLError(myError, "ApplyServiceTaxLog", gModuleName)
+            Throw LANVOVEXError(myError, "ApplyServiceTaxLog", gModuleName)
         End Try
     End Function
 End Class

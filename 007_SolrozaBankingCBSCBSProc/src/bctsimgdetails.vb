@@ -60,7 +60,7 @@ Public Class bctsimgdetails
             mvarMasterID = CInt(IIf(IsDBNull(ds.Rows(0).Item("MasterID")), 0, ds.Rows(0).Item("MasterID")))
             If Not IsDBNull(rsMain.Rows(0).Item("FrontSide")) Then
                 ' The column must hold a byte array, or the cast fails and is rethrown through
-                ' VSTLError.
+                ' LANVOVEXError.
                 FrontSide = CType(rsMain.Rows(0).Item("FrontSide"), Byte())
             Else
                 FrontSide = Nothing
@@ -72,7 +72,7 @@ Public Class bctsimgdetails
             End If
             ds = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -96,7 +96,7 @@ Public Class bctsimgdetails
             End If
             ds = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -113,7 +113,7 @@ Public Class bctsimgdetails
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAuto", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByAuto", gModuleName)
         Finally
             lData = Nothing
         End Try
@@ -142,7 +142,7 @@ Public Class bctsimgdetails
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             lData = Nothing
         End Try

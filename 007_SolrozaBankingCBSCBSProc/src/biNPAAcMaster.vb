@@ -313,11 +313,11 @@ Public Class biNPAAcMaster
             End If
             objData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
     ''' <summary>
-    ''' Returns the data layer's result. Failures are wrapped by VSTLError and rethrown rather than
+    ''' Returns the data layer's result. Failures are wrapped by LANVOVEXError and rethrown rather than
     ''' returned as False. UpdateMode is not changed here, even though it is passed ByRef.
     ''' </summary>
     Public Function InsertUpdateRecord(ByRef UpdateMode As Enums.EnumClass.DataUpdateEnum) As Boolean
@@ -348,7 +348,7 @@ Public Class biNPAAcMaster
             ' therefore read back as 0 or Date.MinValue.
             If InsertUpdateRecord Then FillProperties()
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -365,7 +365,7 @@ Public Class biNPAAcMaster
             End If
             objData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCurrentNPAAcDetails", g_modName)
+            Throw LANVOVEXError(ex, "GetCurrentNPAAcDetails", g_modName)
         End Try
     End Function
 #End Region

@@ -162,7 +162,7 @@ Public Class biNPAINTIndicator
             rsDetl = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -193,7 +193,7 @@ Public Class biNPAINTIndicator
             rsDetl = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
 
     End Sub
@@ -229,7 +229,7 @@ Public Class biNPAINTIndicator
 
         Catch ex As Exception
             objException = ex
-            Throw VSTLError(objException, "GetRecord", gModuleName)
+            Throw LANVOVEXError(objException, "GetRecord", gModuleName)
         End Try
 
     End Function
@@ -279,7 +279,7 @@ Public Class biNPAINTIndicator
 
         Catch ex As Exception
             objException = ex
-            Throw VSTLError(objException, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(objException, "InsertUpdateRecord", gModuleName)
         End Try
 
     End Function
@@ -304,7 +304,7 @@ Public Class biNPAINTIndicator
 
         Catch ex As Exception
             objException = ex
-            Throw VSTLError(objException, "GetList", gModuleName)
+            Throw LANVOVEXError(objException, "GetList", gModuleName)
         Finally
             rsTemp = Nothing
             objSaving = Nothing
@@ -394,7 +394,7 @@ Public Class biNPAINTIndicator
 
         Catch ex As Exception
             objException = ex
-            Throw VSTLError(objException, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(objException, "RecordChanges", gModuleName)
         End Try
 
     End Sub

@@ -51,9 +51,9 @@ Public Class biNPAIntMaster
             objDbLog = Nothing
 
         Catch ex As Exception
-            ' Any failure, including a data-layer error, is rethrown through VSTLError tagged with
+            ' Any failure, including a data-layer error, is rethrown through LANVOVEXError tagged with
             ' this method and module name.
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
 
     End Function
@@ -88,7 +88,7 @@ Public Class biNPAIntMaster
             If InsertUpdateRecord = True Then FillProperties()
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
 
     End Function

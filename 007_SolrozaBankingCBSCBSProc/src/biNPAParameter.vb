@@ -448,7 +448,7 @@ Public Class biNPAParameter
 
     ''' <summary>
     ''' Loads the record with this Auto into rsMain and the properties. It returns True only when a
-    ''' row was found. Errors are wrapped by VSTLError and rethrown.
+    ''' row was found. Errors are wrapped by LANVOVEXError and rethrown.
     ''' </summary>
     Public Function GetRecord(ByVal iAuto As Integer) As Boolean
         Try
@@ -463,7 +463,7 @@ Public Class biNPAParameter
             End If
             dXXX = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -513,7 +513,7 @@ Public Class biNPAParameter
             If UpdateMode = Enums.EnumClass.DataUpdateEnum.Add Then ADDChangeHistory(9999, "iNPAParameter", "Auto", Auto_Renamed, "New NPA Parameter" & Auto_Renamed, Auto_Renamed, 0, Operator_Renamed, Operator_Renamed, , CorrectedNode, Auto_Renamed)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", "NPAParameter")
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", "NPAParameter")
         Finally
             dXXX = Nothing
         End Try
@@ -726,7 +726,7 @@ Public Class biNPAParameter
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
     End Sub
 
@@ -741,7 +741,7 @@ Public Class biNPAParameter
             Table = dXXX.GetList(pAcType)
             GetList = Table
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             dXXX = Nothing
             ' Clearing the local Table does not clear the function result. GetList already holds
@@ -763,7 +763,7 @@ Public Class biNPAParameter
                 GetRecordByCode = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByCode", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecordByCode", gModuleName)
         Finally
             dXXX = Nothing
         End Try
@@ -779,7 +779,7 @@ Public Class biNPAParameter
             dXXX = New CBSData.diNPAParameter
             GetNPADescritpion = dXXX.GetNPADescritpion(Code)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNPADescritpion", gModuleName)
+            Throw LANVOVEXError(ex, "GetNPADescritpion", gModuleName)
         Finally
             dXXX = Nothing
         End Try

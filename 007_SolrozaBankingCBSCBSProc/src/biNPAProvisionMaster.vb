@@ -12,7 +12,7 @@ Public Class biNPAProvisionMaster
     ''' <summary>
     ''' Holds one provision row of a non-performing loan account. GetRecord loads it by its Auto
     ''' number and InsertUpdateRecord saves it through diNPAProvisionMaster. Errors from both are
-    ''' wrapped by VSTLError with the method and module name.
+    ''' wrapped by LANVOVEXError with the method and module name.
     ''' </summary>
     Private Const gModuleName As String = "biNPAProvisionMaster"
     Private mvarAuto As Integer 'local copy
@@ -288,7 +288,7 @@ Public Class biNPAProvisionMaster
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -324,7 +324,7 @@ Public Class biNPAProvisionMaster
     If ret Then FillProperties()
             Return ret
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
 
     End Function

@@ -9,7 +9,7 @@ Public Class biNPAReason
 
     ''' <summary>
     ''' Holds one NPA reason, keyed by Code, and loads, saves and lists reasons through diNPAReason.
-    ''' Errors are wrapped by VSTLError with the method and module name.
+    ''' Errors are wrapped by LANVOVEXError with the method and module name.
     ''' </summary>
     Private Const gModuleName As String = "biNPAReason"
     Private mvarCode As Short 'local copy
@@ -111,7 +111,7 @@ Public Class biNPAReason
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -143,7 +143,7 @@ Public Class biNPAReason
 
             Return ret
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -156,7 +156,7 @@ Public Class biNPAReason
             rsTemp = obj.GetList
             Return rsTemp
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             ' Return has already taken the table, so clearing the local here does not change what
             ' the caller gets.

@@ -206,7 +206,7 @@ Partial Public Class bibc
             ' The rethrow adds this method's name and the module name to the error. Fields
             ' assigned before the failing column keep their new values and the fields after it
             ' keep their old ones, because nothing is rolled back.
-            Throw basGen.VSTLError(ex, "FillProperties", g_modName)
+            Throw basGen.LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 #End Region

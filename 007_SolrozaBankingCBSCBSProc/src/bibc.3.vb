@@ -297,7 +297,7 @@ Partial Public Class bibc
 		Catch ex As Exception
 			' Any failure is rethrown, tagged with this method and module name. Columns written
 			' before the failure keep their new values.
-			Throw VSTLError(ex, "FillRs", g_modName)
+			Throw LANVOVEXError(ex, "FillRs", g_modName)
 		End Try
 	End Sub
 End Class

@@ -41,7 +41,7 @@ Partial Public Class bibc
             mBranchMaster = New bBranchMaster
             mBankParameters = New bBankParameters
         Catch ex As Exception
-            Throw VSTLError(ex, "Class_Initialize_Renamed", g_modName)
+            Throw LANVOVEXError(ex, "Class_Initialize_Renamed", g_modName)
         End Try
     End Sub
 
@@ -138,7 +138,7 @@ Partial Public Class bibc
             rs = Nothing
             Return GetRecord
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
     End Function
 
@@ -355,7 +355,7 @@ Partial Public Class bibc
             rs = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
 
     End Function
@@ -375,7 +375,7 @@ Partial Public Class bibc
             ' value.
             If mbills.GetRecord(ibctype) Then remtglno = mbills.SelfBrAdvGLAc
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateRemitDetails", g_modName)
+            Throw LANVOVEXError(ex, "UpdateRemitDetails", g_modName)
         End Try
     End Function
 
@@ -403,7 +403,7 @@ Partial Public Class bibc
             IsValid = bFlag
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
         End Try
     End Function
 
@@ -616,7 +616,7 @@ Partial Public Class bibc
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "BookingEntryValidate", g_modName)
+            Throw LANVOVEXError(ex, "BookingEntryValidate", g_modName)
         End Try
     End Function
 

@@ -172,7 +172,7 @@ Partial Public Class bibc
             mObjChequeBook = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ChqRecValidate", g_modName)
+            Throw LANVOVEXError(ex, "ChqRecValidate", g_modName)
         End Try
         ' Reached only when no check exits early; every Exit Function above returns the function's
         ' unassigned implicit result, which is False.
@@ -183,7 +183,7 @@ Partial Public Class bibc
         Try
 
         Catch ex As Exception
-            Throw VSTLError(ex, "sPostClearingEntries", g_modName)
+            Throw LANVOVEXError(ex, "sPostClearingEntries", g_modName)
         End Try
     End Sub
     ''' <summary>
@@ -201,7 +201,7 @@ Partial Public Class bibc
             mCommission = Nothing
             Return mFinalTable
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetCommiPostReturnList", g_modName)
+            Throw LANVOVEXError(ex, "fGetCommiPostReturnList", g_modName)
         End Try
     End Function
 
@@ -378,7 +378,7 @@ Partial Public Class bibc
             mDaily = Nothing
             mInnerIBCData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "fPostAcEntriesForIBC", g_modName)
+            Throw LANVOVEXError(ex, "fPostAcEntriesForIBC", g_modName)
         End Try
     End Function
 

@@ -84,7 +84,7 @@ Partial Public Class bibc
                 End With
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateChargesVouchers", g_modName)
+            Throw LANVOVEXError(ex, "GenerateChargesVouchers", g_modName)
         End Try
     End Sub
     ''' <summary>
@@ -182,7 +182,7 @@ Partial Public Class bibc
                 End With
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateChargesVouchersAUCB", g_modName)
+            Throw LANVOVEXError(ex, "GenerateChargesVouchersAUCB", g_modName)
         End Try
     End Sub
     ''' <summary>
@@ -203,7 +203,7 @@ Partial Public Class bibc
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkChqPaid", g_modName)
+            Throw LANVOVEXError(ex, "MarkChqPaid", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -218,7 +218,7 @@ Partial Public Class bibc
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetList", g_modName)
+            Throw LANVOVEXError(ex, "fGetList", g_modName)
         End Try
     End Function
 
@@ -260,7 +260,7 @@ Partial Public Class bibc
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "ChqRealisedFromClearing", g_modName)
+            Throw LANVOVEXError(ex, "ChqRealisedFromClearing", g_modName)
         End Try
     End Function
     Public Function ChqReturnedFromClearing(ByVal pBranchCode As Integer, ByVal pBillCtrlCode As Short, ByVal pibcnumber As Integer, ByVal pyear As Integer, ByVal pOperatorID As Integer, ByVal pNodeId As Integer) As Boolean
@@ -287,7 +287,7 @@ Partial Public Class bibc
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "ChqReturnedFromClearing", g_modName)
+            Throw LANVOVEXError(ex, "ChqReturnedFromClearing", g_modName)
         End Try
     End Function
 
@@ -340,7 +340,7 @@ Partial Public Class bibc
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkOBCAsRemitted", g_modName)
+            Throw LANVOVEXError(ex, "MarkOBCAsRemitted", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -360,7 +360,7 @@ Partial Public Class bibc
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "fIsOBCInIBC", g_modName)
+            Throw LANVOVEXError(ex, "fIsOBCInIBC", g_modName)
         End Try
     End Function
     Public Function GetBaseTypeFromBillscontrol(ByVal pCode As Integer) As Integer
@@ -369,7 +369,7 @@ Partial Public Class bibc
             GetBaseTypeFromBillscontrol = objIBC.GetBaseTypeFromBillscontrol(pCode)
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBaseTypeFromBillscontrol", g_modName)
+            Throw LANVOVEXError(ex, "GetBaseTypeFromBillscontrol", g_modName)
         End Try
     End Function
     Public Function GetLcDetails(ByVal pLcNo As Double) As DataTable
@@ -378,7 +378,7 @@ Partial Public Class bibc
             GetLcDetails = objIBC.GetLcDetails(pLcNo)
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLcDetails", g_modName)
+            Throw LANVOVEXError(ex, "GetLcDetails", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -427,7 +427,7 @@ Partial Public Class bibc
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "fIsOBCInOBC", g_modName)
+            Throw LANVOVEXError(ex, "fIsOBCInOBC", g_modName)
         End Try
     End Function
 
@@ -440,7 +440,7 @@ Partial Public Class bibc
             fMarkAsIBCRecInOBC = objobc.fMarkAsIBCRecInOBC(recbranch, OBCType, OBCNumber, OBCYear, Me.FetchWorkingDate(BranchCode))
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "fMarkAsIBCRecInOBC", g_modName)
+            Throw LANVOVEXError(ex, "fMarkAsIBCRecInOBC", g_modName)
         End Try
     End Function
 
@@ -533,7 +533,7 @@ Partial Public Class bibc
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "fAddInOBCRecTable", g_modName)
+            Throw LANVOVEXError(ex, "fAddInOBCRecTable", g_modName)
         End Try
     End Function
 
@@ -563,7 +563,7 @@ Partial Public Class bibc
             End With
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSchFromCtrl", g_modName)
+            Throw LANVOVEXError(ex, "GetSchFromCtrl", g_modName)
         End Try
     End Function
 End Class

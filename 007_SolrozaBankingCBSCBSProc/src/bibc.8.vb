@@ -56,7 +56,7 @@ Partial Public Class bibc
             End If
         Catch ex As Exception
             ' Any failure is rethrown, wrapped with this module's name.
-            Throw basGen.VSTLError(ex, "GenerateChargesVouchers", g_modName)
+            Throw basGen.LANVOVEXError(ex, "GenerateChargesVouchers", g_modName)
         End Try
 
     End Sub

@@ -12,7 +12,7 @@ Public Class bibit
     Implements IDisposable
 
     ''' <summary>
-    ''' Module name passed to VSTLError so wrapped errors show this class as their source.
+    ''' Module name passed to LANVOVEXError so wrapped errors show this class as their source.
     ''' </summary>
     Private Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bibit"
     Private disposed As Boolean = False
@@ -567,7 +567,7 @@ Public Class bibit
                 mvarCurrencyAmount = IIf(IsDBNull(.Rows(0).Item("CurrencyAmount")), 0, .Rows(0).Item("CurrencyAmount"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         Finally
 
         End Try
@@ -649,7 +649,7 @@ Public Class bibit
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         Finally
         End Try
     End Sub
@@ -760,7 +760,7 @@ Public Class bibit
 lblMod:
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             mds = Nothing
         End Try
@@ -808,7 +808,7 @@ lblMod:
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
         End Try
     End Function
@@ -825,7 +825,7 @@ lblMod:
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
         Finally
         End Try
     End Function
@@ -850,7 +850,7 @@ lblMod:
 
             ' The originating entry is looked up in RefBranch, using the four-digit year taken
             ' from IBITdate. If no row is found, Rows(0) throws, and the error is rethrown through
-            ' VSTLError.
+            ' LANVOVEXError.
             rsTemp = mds.GetRecord(RefBranch, IBITCode, _
                         VB6.Format(IBITdate, "YYYY"), Number, Nothing)
             If Amount <> rsTemp.Rows(0).Item("Amount") Then
@@ -858,7 +858,7 @@ lblMod:
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ResponseValid", g_modName)
+            Throw LANVOVEXError(ex, "ResponseValid", g_modName)
         End Try
 
     End Function
@@ -884,7 +884,7 @@ lblMod:
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAutoNo", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordByAutoNo", g_modName)
         Finally
             mds = Nothing
         End Try
@@ -910,7 +910,7 @@ lblMod:
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "isValidBranch", g_modName)
+            Throw LANVOVEXError(ex, "isValidBranch", g_modName)
         End Try
 
 
@@ -970,7 +970,7 @@ CommitTrans:
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PassRejectEntry", g_modName)
+            Throw LANVOVEXError(ex, "PassRejectEntry", g_modName)
         Finally
 
         End Try
@@ -989,7 +989,7 @@ CommitTrans:
             mObj = New dIBIT
             GetUnAuthorisedList = mObj.GetUnAuthorisedList(pListFor, pBranchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedList", g_modName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedList", g_modName)
         End Try
 
 
@@ -1013,7 +1013,7 @@ CommitTrans:
             mObj = New dIBIT
             GetListToSplit = mObj.GetListToSplit(pListFor, pBranchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToSplit", g_modName)
+            Throw LANVOVEXError(ex, "GetListToSplit", g_modName)
         End Try
 Skiplbl:
     End Function
@@ -1025,7 +1025,7 @@ Skiplbl:
             mObj = New dIBIT
             GetSplitIBITNoFromOriginateIBITNo = mObj.GetSplitIBITNoFromOriginateIBITNo(IBITNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToSplit", g_modName)
+            Throw LANVOVEXError(ex, "GetListToSplit", g_modName)
         Finally
             mObj = Nothing
         End Try
@@ -1058,7 +1058,7 @@ Skiplbl:
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForResponse", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordForResponse", g_modName)
         Finally
 
         End Try
@@ -1089,7 +1089,7 @@ Skiplbl:
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "SplitEntry", g_modName)
+            Throw LANVOVEXError(ex, "SplitEntry", g_modName)
 
         Finally
 
@@ -1110,7 +1110,7 @@ lblSkip:
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "getIBITCodeDescr", g_modName)
+            Throw LANVOVEXError(ex, "getIBITCodeDescr", g_modName)
         Finally
             mObj = Nothing
 
@@ -1160,7 +1160,7 @@ lblSkip:
             mObj = New dIBIT
             GetListForIBITSplitAutho = mObj.GetListForIBITSplitAutho(pBranchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForIBITSplitAutho", g_modName)
+            Throw LANVOVEXError(ex, "GetListForIBITSplitAutho", g_modName)
         End Try
 Skiplbl:
     End Function

@@ -127,7 +127,7 @@ End Property
                Status = IIf(IsDBNull(.Rows(0).Item("Status")), 0, .Rows(0).Item("Status"))
            End With
        Catch ex As Exception
-           Throw VSTLError(ex, "FillProperties", g_modName)
+           Throw LANVOVEXError(ex, "FillProperties", g_modName)
        End Try
    End Sub
 
@@ -147,7 +147,7 @@ End Property
                .Rows(0).Item("Status") = IIf(Status = 0, 0, Status)
            End With
        Catch ex As Exception
-           Throw VSTLError(ex, "FiilRs", g_modName)
+           Throw LANVOVEXError(ex, "FiilRs", g_modName)
        End Try
    End Sub
 
@@ -164,7 +164,7 @@ End Property
            End If
            obj = Nothing
        Catch ex As Exception
-           Throw VSTLError(ex, "GetRecord", g_modName)
+           Throw LANVOVEXError(ex, "GetRecord", g_modName)
        End Try
    End Function
 
@@ -179,7 +179,7 @@ End Property
                Return obj.GetList(ListType, pCurrency)
            End If
        Catch ex As Exception
-           Throw VSTLError(ex, "GetList", g_modName)
+           Throw LANVOVEXError(ex, "GetList", g_modName)
        End Try
    End Function
 
@@ -216,7 +216,7 @@ End Property
            End If
            ObjIbitData = Nothing
        Catch ex As Exception
-           Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+           Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
        End Try
    End Function
     Private Sub RecordChanges()
@@ -279,7 +279,7 @@ End Property
                 End With
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", g_modName)
+            Throw LANVOVEXError(ex, "RecordChanges", g_modName)
         End Try
     End Sub
     Public Function IsValid() As Boolean
@@ -317,7 +317,7 @@ End Property
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
         End Try
     End Function
     Public Function IsAcNoExisting(ByVal pAcno As Double) As Boolean
@@ -328,7 +328,7 @@ End Property
 
             Return obj.IsAcNoExisting(pAcno)
         Catch ex As Exception
-            Throw VSTLError(ex, "IsAcNoExisting", g_modName)
+            Throw LANVOVEXError(ex, "IsAcNoExisting", g_modName)
         End Try
     End Function
 
@@ -363,7 +363,7 @@ End Property
             End If
             obj = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "PassReject", g_modName)
+            Throw LANVOVEXError(ex, "PassReject", g_modName)
         End Try
     End Function
 
@@ -375,7 +375,7 @@ End Property
 
             Return obj.GetUnAuthorisedList()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedList", g_modName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedList", g_modName)
         End Try
     End Function
     Public Function GetRecordByAcNo(ByVal pAcno As Double, Optional ByVal dt As DataTable = Nothing) As Boolean
@@ -390,7 +390,7 @@ End Property
             End If
             obj = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordByAcNo", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordByAcNo", g_modName)
         End Try
     End Function
    Public Function CheckCodeExistInIBIT(ByVal pIBITCode As Integer) As Boolean
@@ -403,7 +403,7 @@ End Property
            End If
            obj = Nothing
        Catch ex As Exception
-           Throw VSTLError(ex, "CheckCodeExistInIBIT", g_modName)
+           Throw LANVOVEXError(ex, "CheckCodeExistInIBIT", g_modName)
        End Try
    End Function
 
@@ -417,7 +417,7 @@ End Property
            End If
            obj = Nothing
        Catch ex As Exception
-           Throw VSTLError(ex, "isLastNumberUsed", g_modName)
+           Throw LANVOVEXError(ex, "isLastNumberUsed", g_modName)
        End Try
    End Function
 
@@ -427,7 +427,7 @@ End Property
            ObjData = New DataCommon
            Return ObjData.GetNextAutoNo("ibitdetails", "Code")
        Catch ex As Exception
-           Throw VSTLError(ex, "getNextCode", g_modName)
+           Throw LANVOVEXError(ex, "getNextCode", g_modName)
        End Try
    End Function
 End Class

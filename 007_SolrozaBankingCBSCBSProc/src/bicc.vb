@@ -1087,7 +1087,7 @@ Public Class bicc
 
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -1356,7 +1356,7 @@ Public Class bicc
                 End Select
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -1376,7 +1376,7 @@ Public Class bicc
             mReturnReason = New breturnreason
             mBankParameters = New bBankParameters
         Catch ex As Exception
-            Throw VSTLError(ex, "Class_Initialize_Renamed", g_modName)
+            Throw LANVOVEXError(ex, "Class_Initialize_Renamed", g_modName)
         End Try
     End Sub
 
@@ -1396,7 +1396,7 @@ Public Class bicc
             mReturnReason = Nothing
             mBankParameters = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "Class_Initialize_Renamed", g_modName)
+            Throw LANVOVEXError(ex, "Class_Initialize_Renamed", g_modName)
         End Try
     End Sub
     Public mClearingBanks As New bClearingBanks
@@ -1551,7 +1551,7 @@ Public Class bicc
             End If
             pOCC = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
 
         GetRecord = varResult
@@ -1863,7 +1863,7 @@ Public Class bicc
             InsertUpdateRecord = varResult
             pOCC = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -2249,7 +2249,7 @@ Public Class bicc
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -2280,7 +2280,7 @@ Public Class bicc
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidReturn", g_modName)
+            Throw LANVOVEXError(ex, "IsValidReturn", g_modName)
         End Try
         IsValidReturn = varResult
     End Function
@@ -2389,7 +2389,7 @@ EndP:
             pBill = Nothing
             pClearingTr = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "fPostAcEntriesOnAutho", g_modName)
+            Throw LANVOVEXError(ex, "fPostAcEntriesOnAutho", g_modName)
         End Try
 
         fPostAcEntriesOnAutho = varResult
@@ -2436,7 +2436,7 @@ EndP:
             pBillsCommon = Nothing
             pBill = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "fPostReverseEntries", g_modName)
+            Throw LANVOVEXError(ex, "fPostReverseEntries", g_modName)
         End Try
 
     End Function
@@ -2447,7 +2447,7 @@ EndP:
             pOCC = New dICC
             Return pOCC.fGetList(pList, BranchCode, 0)
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetList", g_modName)
+            Throw LANVOVEXError(ex, "fGetList", g_modName)
         End Try
     End Function
 
@@ -2492,7 +2492,7 @@ EndP:
             End If
             Return vStr
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetQueryStatus", g_modName)
+            Throw LANVOVEXError(ex, "fGetQueryStatus", g_modName)
         End Try
     End Function
 
@@ -2557,7 +2557,7 @@ EndP:
             pBillsControl = Nothing
             pCommission = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkOCCAsRemitted", g_modName)
+            Throw LANVOVEXError(ex, "MarkOCCAsRemitted", g_modName)
         End Try
 
     End Function
@@ -2578,7 +2578,7 @@ EndP:
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "fIsOCCInICC", g_modName)
+            Throw LANVOVEXError(ex, "fIsOCCInICC", g_modName)
         End Try
     End Function
 
@@ -2619,7 +2619,7 @@ EndP:
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "fIsOCCInOCC", g_modName)
+            Throw LANVOVEXError(ex, "fIsOCCInOCC", g_modName)
         End Try
     End Function
 
@@ -2633,7 +2633,7 @@ EndP:
             pOCC = New bocc
             Return pOCC.fMarkAsICCRecInOCC(Me.recbranch, Me.OCCType, Me.OCCNumber, Me.OCCYear, FetchWorkingDate(Me.BranchCode), pIsForRelised)
         Catch ex As Exception
-            Throw VSTLError(ex, "fMarkAsICCRecInOCC", g_modName)
+            Throw LANVOVEXError(ex, "fMarkAsICCRecInOCC", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -2743,7 +2743,7 @@ EndP:
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fAddInOCCRecTable", g_modName)
+            Throw LANVOVEXError(ex, "fAddInOCCRecTable", g_modName)
         End Try
     End Function
 
@@ -2769,7 +2769,7 @@ EndP:
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateRemitDetails", g_modName)
+            Throw LANVOVEXError(ex, "UpdateRemitDetails", g_modName)
         End Try
     End Function
 
@@ -2800,7 +2800,7 @@ EndP:
             pBranchCTRL = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSchFromCtrl", g_modName)
+            Throw LANVOVEXError(ex, "GetSchFromCtrl", g_modName)
         End Try
     End Function
 
@@ -2842,7 +2842,7 @@ EndP:
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkChqPaid", g_modName)
+            Throw LANVOVEXError(ex, "MarkChqPaid", g_modName)
         End Try
 
         pChequePaid = Nothing
@@ -2853,7 +2853,7 @@ EndP:
             IccData = New dICC
             GetRecordForMultipeEntry = IccData.GetRecordForMultipeEntry(pBranchCode, pBillsType, pYear, Nothing)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecordForMultipeEntry", g_modName)
+            Throw LANVOVEXError(ex, "GetRecordForMultipeEntry", g_modName)
         Finally
             IccData = Nothing
         End Try
@@ -2866,7 +2866,7 @@ EndP:
         Try
             IsLotGenerateForICC = IccData.IsLotGenerateForICC(pAcno, pTrnDate, mParticulars)
         Catch ex As Exception
-            Throw VSTLError(ex, "IsLotGenerateForICC", g_modName)
+            Throw LANVOVEXError(ex, "IsLotGenerateForICC", g_modName)
         Finally
             IccData = Nothing
         End Try
@@ -2965,7 +2965,7 @@ EndP:
                 Return True
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "ICCRealizationForNotLocalClearing", g_modName)
+            Throw LANVOVEXError(ex, "ICCRealizationForNotLocalClearing", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -3003,7 +3003,7 @@ EndP:
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "PostAcEntriesOn_ICCRealizationForNotLocalClearing", g_modName)
+            Throw LANVOVEXError(ex, "PostAcEntriesOn_ICCRealizationForNotLocalClearing", g_modName)
         Finally
             pBillsCommon = Nothing
             pBill = Nothing
@@ -3046,7 +3046,7 @@ EndP:
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "fIsAcNoValid", g_modName)
+            Throw LANVOVEXError(ex, "fIsAcNoValid", g_modName)
         Finally
             pacdb = Nothing
         End Try

@@ -15,7 +15,7 @@ Public Class binsurancecontrol
     Inherits BusinessCommon
 
     ''' <summary>
-    ''' Module name passed with each procedure name to VSTLError, so wrapped errors show which class
+    ''' Module name passed with each procedure name to LANVOVEXError, so wrapped errors show which class
     ''' raised them.
     ''' </summary>
     Private Const g_modName As String = "Solroza.Banking.CBS.CBSProc.binsurancecontrol"
@@ -505,8 +505,8 @@ Public Class binsurancecontrol
             End With
         Catch exp As Exception
             ' Every method here wraps any exception with its procedure name and g_modName through
-            ' VSTLError and rethrows it. Callers receive the exception, never a partial result.
-            Throw VSTLError(exp, strProcName, g_modName)
+            ' LANVOVEXError and rethrows it. Callers receive the exception, never a partial result.
+            Throw LANVOVEXError(exp, strProcName, g_modName)
         End Try
     End Sub
 
@@ -520,7 +520,7 @@ Public Class binsurancecontrol
         Try
             ' Column names here must match those read in FillProperties and RecordChanges. A name
             ' missing from the table makes the assignment throw, and the error is rethrown through
-            ' VSTLError.
+            ' LANVOVEXError.
             With rsMain
                 .Rows(0).Item("InsuranceType") = InsuranceType
                 .Rows(0).Item("Amount1") = Amount1
@@ -566,14 +566,14 @@ Public Class binsurancecontrol
 
             End With
         Catch exp As Exception
-            Throw VSTLError(exp, strProcName, g_modName)
+            Throw LANVOVEXError(exp, strProcName, g_modName)
         End Try
     End Sub
 
     ''' <summary>
     ''' Returns True only when the data layer returns at least one row. Otherwise the result stays
     ''' at its default of False and the properties keep whatever values they held before. Failures
-    ''' are rethrown through VSTLError rather than reported as False.
+    ''' are rethrown through LANVOVEXError rather than reported as False.
     ''' </summary>
     Public Function GetRecord(ByVal intInsuranceType As Integer, Optional ByRef sQuery As Object = Nothing) As Boolean
         Dim impInsuranceControlDAL As CBSData.dinsurancecontrol = New CBSData.dinsurancecontrol
@@ -594,7 +594,7 @@ Public Class binsurancecontrol
             End If
             impInsuranceControlDAL = Nothing
         Catch exp As Exception
-            Throw VSTLError(exp, strProcName, g_modName)
+            Throw LANVOVEXError(exp, strProcName, g_modName)
         End Try
     End Function
 
@@ -654,7 +654,7 @@ Public Class binsurancecontrol
             End If
             impInsuranceControlDAL = Nothing
         Catch exp As Exception
-            Throw VSTLError(exp, strProcName, g_modName)
+            Throw LANVOVEXError(exp, strProcName, g_modName)
         End Try
     End Function
 
@@ -671,7 +671,7 @@ Public Class binsurancecontrol
             rsRecord = objInsuranceDAL.GetList
             Return rsRecord
         Catch exp As Exception
-            Throw VSTLError(exp, strProcName, g_modName)
+            Throw LANVOVEXError(exp, strProcName, g_modName)
         End Try
     End Function
 
@@ -882,7 +882,7 @@ Public Class binsurancecontrol
 
             End With
         Catch exp As Exception
-            Throw VSTLError(exp, strProcName, g_modName)
+            Throw LANVOVEXError(exp, strProcName, g_modName)
         End Try
     End Sub
 End Class

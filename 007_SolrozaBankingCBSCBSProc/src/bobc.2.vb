@@ -212,9 +212,9 @@ Partial Public Class bobc
         Catch ex As Exception
             ' Every failure leaves through this line, tagged with "FillProperties" and g_modName.
             ' That includes an empty rsMain, a missing column, or a value that does not fit its
-            ' target type. The original exception is passed to basGen.VSTLError rather than
+            ' target type. The original exception is passed to basGen.LANVOVEXError rather than
             ' rethrown directly.
-            Throw (basGen.VSTLError(ex, "FillProperties", g_modName))
+            Throw (basGen.LANVOVEXError(ex, "FillProperties", g_modName))
         End Try
     End Sub
 

@@ -381,7 +381,7 @@ Partial Public Class bobc
         Catch ex As Exception
             ' The exception is wrapped with this method name and the module name before it is
             ' rethrown.
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
 
     End Sub

@@ -125,7 +125,7 @@ Completed:
             Return retval
 
         Catch excp As Exception
-            Throw VSTLError(excp, "InsUpdDueDtChange", g_modName)
+            Throw LANVOVEXError(excp, "InsUpdDueDtChange", g_modName)
         Finally
             myDO = Nothing
         End Try
@@ -172,7 +172,7 @@ Completed:
             End If
 
         Catch excp As Exception
-            Throw VSTLError(excp, "GetList", g_modName)
+            Throw LANVOVEXError(excp, "GetList", g_modName)
         Finally
             myDO = Nothing
             myDOOCC = Nothing
@@ -474,7 +474,7 @@ Completed:
             Return retval
 
         Catch excp As Exception
-            Throw VSTLError(excp, "IsValid", g_modName)
+            Throw LANVOVEXError(excp, "IsValid", g_modName)
         Finally
             ' These run even on success, so mBranchMaster and mAccounts are always Nothing once
             ' IsValid returns. mBillsControl is left set.
@@ -497,7 +497,7 @@ Completed:
             Return myBO.GetList(myListOptions.Normal, "", 0)
 
         Catch excp As Exception
-            Throw VSTLError(excp, "fgeOwnBranchList", g_modName)
+            Throw LANVOVEXError(excp, "fgeOwnBranchList", g_modName)
         Finally
             myBO = Nothing
         End Try
@@ -513,7 +513,7 @@ Completed:
             Return myBO.GetList(myListOptions.Normal)
 
         Catch excp As Exception
-            Throw VSTLError(excp, "fGetBankList", g_modName)
+            Throw LANVOVEXError(excp, "fGetBankList", g_modName)
         Finally
             myBO = Nothing
         End Try
@@ -530,7 +530,7 @@ Completed:
             ' Only base types of the OCC bills module are listed.
             Return myBO.fGetBaseTypeList(EnBillsModule.OCC, 0)
         Catch excp As Exception
-            Throw VSTLError(excp, "fGetOCCBaseTypeList", g_modName)
+            Throw LANVOVEXError(excp, "fGetOCCBaseTypeList", g_modName)
         Finally
             myBO = Nothing
         End Try
@@ -543,7 +543,7 @@ Completed:
             myBO = New bBuyerMaster
             Return myBO.GetList(myListOptions.Normal)
         Catch excp As Exception
-            Throw VSTLError(excp, "fGetBuyerList", g_modName)
+            Throw LANVOVEXError(excp, "fGetBuyerList", g_modName)
         Finally
             myBO = Nothing
         End Try
@@ -556,7 +556,7 @@ Completed:
             Return True
 
         Catch excp As Exception
-            Throw VSTLError(excp, "fIsBranchValid", g_modName)
+            Throw LANVOVEXError(excp, "fIsBranchValid", g_modName)
         End Try
 
     End Function
@@ -593,7 +593,7 @@ Completed:
                 End If
             End With
         Catch excp As Exception
-            Throw VSTLError(excp, "fIsAcNoValid", g_modName)
+            Throw LANVOVEXError(excp, "fIsAcNoValid", g_modName)
         Finally
             myBO = Nothing
         End Try
@@ -610,7 +610,7 @@ Completed:
             Return myBO.GetPatternList(pValueType)
 
         Catch excp As Exception
-            Throw VSTLError(excp, "fGetCommiPostExchangeList", g_modName)
+            Throw LANVOVEXError(excp, "fGetCommiPostExchangeList", g_modName)
         Finally
             myBO = Nothing
         End Try
@@ -624,7 +624,7 @@ Completed:
             Return 0
 
         Catch excp As Exception
-            Throw VSTLError(excp, "fGetCommiPostReturnAmt", g_modName)
+            Throw LANVOVEXError(excp, "fGetCommiPostReturnAmt", g_modName)
         End Try
 
     End Function
@@ -635,7 +635,7 @@ Completed:
             Return True
 
         Catch excp As Exception
-            Throw VSTLError(excp, "sCreateClearingTransaction", g_modName)
+            Throw LANVOVEXError(excp, "sCreateClearingTransaction", g_modName)
         End Try
 
 
@@ -647,7 +647,7 @@ Completed:
             Return True
 
         Catch excp As Exception
-            Throw VSTLError(excp, "fCreateReceiveTransaction", g_modName)
+            Throw LANVOVEXError(excp, "fCreateReceiveTransaction", g_modName)
         End Try
 
     End Function
@@ -656,7 +656,7 @@ Completed:
         Try
 
         Catch excp As Exception
-            Throw VSTLError(excp, "fCreateReceiveTransaction", g_modName)
+            Throw LANVOVEXError(excp, "fCreateReceiveTransaction", g_modName)
 
         End Try
 

@@ -54,7 +54,7 @@ Partial Public Class bobc
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetBPBDLimit", g_modName)
+            Throw LANVOVEXError(ex, "fGetBPBDLimit", g_modName)
         Finally
             objbLimit = Nothing
             lBaseType = Nothing
@@ -113,7 +113,7 @@ Partial Public Class bobc
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fUpdateBPBDLimit", g_modName)
+            Throw LANVOVEXError(ex, "fUpdateBPBDLimit", g_modName)
         Finally
             objbLimit = Nothing
             lBaseType = Nothing
@@ -172,7 +172,7 @@ Partial Public Class bobc
             fGetQueryStatus = ErrStr
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetQueryStatus ", g_modName)
+            Throw LANVOVEXError(ex, "fGetQueryStatus ", g_modName)
         Finally
             obc = Nothing
             dt = Nothing
@@ -192,7 +192,7 @@ Partial Public Class bobc
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fFetchQueryDetails", g_modName)
+            Throw LANVOVEXError(ex, "fFetchQueryDetails", g_modName)
         Finally
             obc = Nothing
         End Try
@@ -230,7 +230,7 @@ Partial Public Class bobc
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetIntAmt ", g_modName)
+            Throw LANVOVEXError(ex, "fGetIntAmt ", g_modName)
         Finally
             obcbr = Nothing
         End Try
@@ -262,7 +262,7 @@ Partial Public Class bobc
             pDiscountAmt = pSanctionAmt - nMarginAmt
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CalculateMarginAndInt", g_modName)
+            Throw LANVOVEXError(ex, "CalculateMarginAndInt", g_modName)
         End Try
 
     End Function
@@ -279,7 +279,7 @@ Partial Public Class bobc
             ' wrapper only wraps errors.
             MarkDespatch = obcData.MarkDespatch(pBranchCode, pOperator, pDespatchSchDate, pReDespatch, pSchTypeFrom, pSchTypeTo, PFromYear, pToYear, pFromNo, pToNo, pBillDateFrom, pBillDateTo, pPurchase, pNonPurchase, pFromSendBranch, pToSendBranch, pFromAmt, pToAmt, pForPreview, pRecCnt, pOwnBr, pIsOrderbyNum, pFromOtherBankName, pToOtherBankName)
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkDespatch", g_modName)
+            Throw LANVOVEXError(ex, "MarkDespatch", g_modName)
         Finally
             obcData = Nothing
         End Try
@@ -317,7 +317,7 @@ Partial Public Class bobc
             ' An isreceived value other than 0 or 1 also ends here, but no message is set.
             Return False
         Catch ex As Exception
-            Throw VSTLError(ex, "IsOBCDueDtEditable", g_modName)
+            Throw LANVOVEXError(ex, "IsOBCDueDtEditable", g_modName)
         Finally
             objdobc = Nothing
             obcdt = Nothing
@@ -351,7 +351,7 @@ Partial Public Class bobc
             End If
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidDueDtChange", g_modName)
+            Throw LANVOVEXError(ex, "IsValidDueDtChange", g_modName)
         Finally
             objbBillsControl = Nothing
             resultdt = Nothing
@@ -428,7 +428,7 @@ Partial Public Class bobc
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fPostDiffVoucher", g_modName)
+            Throw LANVOVEXError(ex, "fPostDiffVoucher", g_modName)
         Finally
             objBillsCommon = Nothing
             objbBillsControl = Nothing
@@ -479,7 +479,7 @@ Partial Public Class bobc
             End Select
 
         Catch ex As Exception
-            Throw VSTLError(ex, "setIntApplDates", g_modName)
+            Throw LANVOVEXError(ex, "setIntApplDates", g_modName)
         End Try
 
 
@@ -532,7 +532,7 @@ Partial Public Class bobc
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fMarkOBCAsRecOnIBCRealise", g_modName)
+            Throw LANVOVEXError(ex, "fMarkOBCAsRecOnIBCRealise", g_modName)
         Finally
             objbOBC = Nothing
         End Try

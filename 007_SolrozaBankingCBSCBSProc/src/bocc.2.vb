@@ -177,7 +177,7 @@ Partial Public Class bocc
         Catch ex As Exception
             ' The original exception is wrapped together with the method name and module name, so
             ' the reported error shows where the load failed and still carries the first cause.
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
 
         End Try
     End Sub

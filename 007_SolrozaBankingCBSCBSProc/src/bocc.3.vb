@@ -14,7 +14,7 @@ Partial Public Class bocc
         Try
 
             ' Only the first row of rsMain is filled, so the table must hold at least one row. An
-            ' empty table fails here and is rethrown through VSTLError.
+            ' empty table fails here and is rethrown through LANVOVEXError.
             dr = rsMain.Rows(0)
 
             ' These operations write the bill's main details: 1 (entry), 9, 14, 15 and 16.
@@ -368,9 +368,9 @@ Partial Public Class bocc
 
 
         Catch exc As Exception
-            ' Any failure is rethrown through VSTLError, tagged with this method's name and
+            ' Any failure is rethrown through LANVOVEXError, tagged with this method's name and
             ' g_modName.
-            Throw VSTLError(exc, "FillRs", g_modName)
+            Throw LANVOVEXError(exc, "FillRs", g_modName)
         End Try
     End Sub
 

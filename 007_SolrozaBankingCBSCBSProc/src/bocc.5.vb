@@ -316,7 +316,7 @@ Partial Public Class bocc
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
         Finally
             lBillsControlBranch = Nothing
             lBillsControl = Nothing
@@ -410,7 +410,7 @@ Partial Public Class bocc
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ValidLimit", g_modName)
+            Throw LANVOVEXError(ex, "ValidLimit", g_modName)
         End Try
 
     End Function
@@ -429,7 +429,7 @@ Partial Public Class bocc
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fValidateRecAutho", g_modName)
+            Throw LANVOVEXError(ex, "fValidateRecAutho", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -451,7 +451,7 @@ Partial Public Class bocc
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "fValidateReceive", g_modName)
+            Throw LANVOVEXError(ex, "fValidateReceive", g_modName)
         End Try
     End Function
     Public Function fGetOwnBranchList() As DataTable
@@ -461,7 +461,7 @@ Partial Public Class bocc
 
             fGetOwnBranchList = lBranchMaster.GetList(EnumClass.myListOptions.Active, "", 0)
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetOwnBranchList", g_modName)
+            Throw LANVOVEXError(ex, "fGetOwnBranchList", g_modName)
         Finally
             lBranchMaster = Nothing
         End Try
@@ -473,7 +473,7 @@ Partial Public Class bocc
 
             fGetBankList = lBankMaster.GetList(EnumClass.myListOptions.Active)
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetBankList", g_modName)
+            Throw LANVOVEXError(ex, "fGetBankList", g_modName)
         Finally
             lBankMaster = Nothing
         End Try
@@ -485,7 +485,7 @@ Partial Public Class bocc
 
             fGetOCCBaseTypeList = lBillsControl.fGetBaseTypeList(EnumClass.EnBillsModule.Occ, 0)
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetOCCBaseTypeList", g_modName)
+            Throw LANVOVEXError(ex, "fGetOCCBaseTypeList", g_modName)
         Finally
             lBillsControl = Nothing
         End Try
@@ -494,7 +494,7 @@ Partial Public Class bocc
         Try
             fIsBranchValid = True
         Catch ex As Exception
-            Throw VSTLError(ex, "fIsBranchValid", g_modName)
+            Throw LANVOVEXError(ex, "fIsBranchValid", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -540,7 +540,7 @@ Partial Public Class bocc
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fIsAcNoValid", g_modName)
+            Throw LANVOVEXError(ex, "fIsAcNoValid", g_modName)
         Finally
             lAccounts = Nothing
         End Try
@@ -550,7 +550,7 @@ Partial Public Class bocc
             fIsInstrumentNoValid = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fIsInstrumentNoValid", g_modName)
+            Throw LANVOVEXError(ex, "fIsInstrumentNoValid", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -589,7 +589,7 @@ Partial Public Class bocc
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fValidateForBaseType1", g_modName)
+            Throw LANVOVEXError(ex, "fValidateForBaseType1", g_modName)
         End Try
     End Function
     Private Function fValidateForBaseType2() As Boolean
@@ -650,7 +650,7 @@ Partial Public Class bocc
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fValidateForBaseType2", g_modName)
+            Throw LANVOVEXError(ex, "fValidateForBaseType2", g_modName)
         Finally
             lClearingBank = Nothing
             lClearingBranch = Nothing
@@ -666,7 +666,7 @@ Partial Public Class bocc
             lChargesPattern = New bCommission
             fGetCommiPostReturnList = lChargesPattern.GetPatternList(pValueType)
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetCommiPostReturnList", g_modName)
+            Throw LANVOVEXError(ex, "fGetCommiPostReturnList", g_modName)
         Finally
             lChargesPattern = Nothing
         End Try
@@ -675,7 +675,7 @@ Partial Public Class bocc
         Try
 
         Catch ex As Exception
-            Throw VSTLError(ex, "fGetCommiPostReturnAmt", g_modName)
+            Throw LANVOVEXError(ex, "fGetCommiPostReturnAmt", g_modName)
         Finally
         End Try
     End Function
@@ -683,7 +683,7 @@ Partial Public Class bocc
         Try
 
         Catch ex As Exception
-            Throw VSTLError(ex, "sPostAccountingEntries", g_modName)
+            Throw LANVOVEXError(ex, "sPostAccountingEntries", g_modName)
         End Try
     End Sub
 

@@ -100,7 +100,7 @@ Partial Public Class bocc
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "fCreateClearingTransaction", g_modName)
+            Throw LANVOVEXError(ex, "fCreateClearingTransaction", g_modName)
         Finally
             lTran = Nothing
             lruns = Nothing
@@ -157,7 +157,7 @@ Partial Public Class bocc
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "fIsCommiPostReturnCodeValid", g_modName)
+            Throw LANVOVEXError(ex, "fIsCommiPostReturnCodeValid", g_modName)
         Finally
             lOBCReceive = Nothing
         End Try
@@ -186,7 +186,7 @@ Partial Public Class bocc
                 GetList = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "fIsCommiPostReturnCodeValid", g_modName)
+            Throw LANVOVEXError(ex, "fIsCommiPostReturnCodeValid", g_modName)
         Finally
             lOBC = Nothing
             lOCC = Nothing

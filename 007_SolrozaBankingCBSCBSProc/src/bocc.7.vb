@@ -412,7 +412,7 @@ Partial Public Class bocc
       Catch exc As Exception
          ' Any exception is rethrown wrapped with the method and module names. ErrorStr carries
          ' only the failures reported as False.
-         Throw VSTLError(exc, "fAcEntriesOnChqPurchase", g_modName)
+         Throw LANVOVEXError(exc, "fAcEntriesOnChqPurchase", g_modName)
       Finally
          bBillsCom = Nothing
          bBillsCtrl = Nothing
@@ -457,7 +457,7 @@ Partial Public Class bocc
          End With
          Return Nothing
       Catch ex As Exception
-         Throw VSTLError(ex, "AddDataToProvTable", g_modName)
+         Throw LANVOVEXError(ex, "AddDataToProvTable", g_modName)
       Finally
          docc = Nothing
       End Try

@@ -88,7 +88,7 @@ Public Class breturnreason
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -118,7 +118,7 @@ Public Class breturnreason
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -141,7 +141,7 @@ Public Class breturnreason
             dReturnReason = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
 
     End Function
@@ -177,7 +177,7 @@ Public Class breturnreason
             End If
             InsertUpdateRecord = Retval
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         End Try
     End Function
 
@@ -230,7 +230,7 @@ Public Class breturnreason
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", g_modName)
+            Throw LANVOVEXError(ex, "RecordChanges", g_modName)
         End Try
     End Sub
 
@@ -250,7 +250,7 @@ Public Class breturnreason
             dReturnReason = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", g_modName)
+            Throw LANVOVEXError(ex, "GetList", g_modName)
         End Try
     End Function
 
@@ -265,7 +265,7 @@ Public Class breturnreason
             GetCTSReturnReasonList = CTSResponseCodesd.GetCTSReturnReasonList()
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCTSReturnReasonList", g_modName)
+            Throw LANVOVEXError(ex, "GetCTSReturnReasonList", g_modName)
         Finally
             CTSResponseCodesd = Nothing
         End Try

@@ -77,7 +77,7 @@ Public Class bsTaxMaster
             GlAcNo = IIf(IsDBNull(dr("GLAcNo")), 0, dr("GLAcNo"))
             RecGlAcNo = IIf(IsDBNull(dr("RecGlAcNo")), 0, dr("RecGlAcNo"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -94,7 +94,7 @@ Public Class bsTaxMaster
             dr("GLAcNo") = IIf(GlAcNo = 0, System.DBNull.Value, GlAcNo)
             dr("RecGlAcNo") = IIf(RecGlAcNo = 0, System.DBNull.Value, RecGlAcNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -121,7 +121,7 @@ Public Class bsTaxMaster
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -149,7 +149,7 @@ Public Class bsTaxMaster
                 Call ADDChangeHistory(9999, "STaxMaster", "Code", Code, "New STax Code " & Code, Code, 0, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, Code, 0, Nothing, Nothing, 0)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             dSTax = Nothing
         End Try
@@ -182,7 +182,7 @@ Public Class bsTaxMaster
             End If
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         End Try
     End Function
 
@@ -191,7 +191,7 @@ Public Class bsTaxMaster
             Dim dSTaxMaster As New dSTaxMaster
             Return dSTaxMaster.GetList()
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 
@@ -200,7 +200,7 @@ Public Class bsTaxMaster
             Dim dSTaxMaster As New dSTaxMaster
             AutoNo = dSTaxMaster.AutoNo()
         Catch ex As Exception
-            Throw VSTLError(ex, "AutoNo", gModuleName)
+            Throw LANVOVEXError(ex, "AutoNo", gModuleName)
         End Try
     End Function
 
@@ -209,7 +209,7 @@ Public Class bsTaxMaster
             Dim dSTaxMaster As New dSTaxMaster
             CalcSetOff = dSTaxMaster.CalcSetOff(mDate, mPercent, mBranchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "CalcSetOff", gModuleName)
+            Throw LANVOVEXError(ex, "CalcSetOff", gModuleName)
         End Try
     End Function
 
@@ -218,7 +218,7 @@ Public Class bsTaxMaster
         Try
             GetMOFGlobalChqQueryData = dSGlobalChq.GetMOFGlobalChqQueryData(chequeNo, workingDate)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetMOFGlobalChqQueryData", gModuleName)
+            Throw LANVOVEXError(ex, "GetMOFGlobalChqQueryData", gModuleName)
         Finally
             dSGlobalChq = Nothing
         End Try
@@ -271,7 +271,7 @@ Public Class bsTaxMaster
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "RecordChanges", gModuleName)
+            Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         End Try
     End Sub
 
@@ -280,7 +280,7 @@ Public Class bsTaxMaster
         Try
             GetCorrectionBatchID = bRunningNo.NextNumber(RunningNumbersEnum.CorrectionID)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCorrectionBatchId", gModuleName)
+            Throw LANVOVEXError(ex, "GetCorrectionBatchId", gModuleName)
         End Try
     End Function
 End Class

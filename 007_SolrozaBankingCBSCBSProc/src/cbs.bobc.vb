@@ -226,7 +226,7 @@ Partial Public Class bobc
         Catch ex As Exception
             ' Any exception is wrapped with the method and module names and rethrown, so
             ' exceptions never come back to the caller as a False result.
-            Throw VSTLError(ex, "fAcEntriesOnBDAndBP", g_modName)
+            Throw LANVOVEXError(ex, "fAcEntriesOnBDAndBP", g_modName)
         Finally
             cBBC = Nothing
             cBC = Nothing
@@ -261,7 +261,7 @@ Partial Public Class bobc
             AddDataToProvTable = dOBC.InsertUpdateNxtYrInt(dt)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "AddDataToProvTable", g_modName)
+            Throw LANVOVEXError(ex, "AddDataToProvTable", g_modName)
         Finally
             dt = Nothing
             dOBC = Nothing
@@ -299,7 +299,7 @@ Partial Public Class bobc
             AddDataToAmortiseTable = AmortISE_INT.InsertUpdateRecord(EnumClass.DataUpdateEnum.Adding)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "AddDataToAmortiseTable", g_modName)
+            Throw LANVOVEXError(ex, "AddDataToAmortiseTable", g_modName)
         Finally
             dt = Nothing
             AmortISE_INT = Nothing

@@ -11,7 +11,7 @@ Imports Solroza.Banking.CBS.Enums
 Public Class bSimpleInterestMaster
     Inherits BusinessCommon
     ''' <summary>
-    ''' Passed to VSTLError so that wrapped errors name this class.
+    ''' Passed to LANVOVEXError so that wrapped errors name this class.
     ''' </summary>
     Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bSimpleInterestMaster"
 
@@ -197,7 +197,7 @@ Public Class bSimpleInterestMaster
     Private Sub FillProperties()
         Try
             ' Only the first row is used. An empty table fails here and the error is wrapped by
-            ' VSTLError.
+            ' LANVOVEXError.
             dr = rsMain.Rows(0)
             ' NULL numbers become 0, NULL dates stay DBNull.Value, and a NULL Particular becomes
             ' "". Option Strict Off converts each value to the property's type.
@@ -218,7 +218,7 @@ Public Class bSimpleInterestMaster
             NpaDate = IIf(IsDBNull(dr("NpaDate")), System.DBNull.Value, dr("NpaDate"))
             Npastatus = IIf(IsDBNull(dr("Npastatus")), 0, dr("Npastatus"))
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -247,7 +247,7 @@ Public Class bSimpleInterestMaster
             dr("NpaDate") = NpaDate
             dr("Npastatus") = IIf(Npastatus = 0, DBNull.Value, Npastatus)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -263,7 +263,7 @@ Public Class bSimpleInterestMaster
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -291,7 +291,7 @@ Public Class bSimpleInterestMaster
             End If
             Return mMaxNO
         Catch ex As Exception
-            Throw VSTLError(ex, "getNextAuto", gModuleName)
+            Throw LANVOVEXError(ex, "getNextAuto", gModuleName)
         Finally
             objData = Nothing
             msql = ""
@@ -323,7 +323,7 @@ Public Class bSimpleInterestMaster
             ' The result of the data class save is passed back as is.
             InsertUpdateRecord = objData.InsertUpdateRecord(rsMain)
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         Finally
             objData = Nothing
         End Try
@@ -427,7 +427,7 @@ Public Class bsocietyResolution
         ' When nothing is loaded, the properties keep their current values.
         If Not rsMain Is Nothing Then
             Dim dr As DataRow
-            ' This line is outside the Try, so an empty table raises an error that VSTLError does
+            ' This line is outside the Try, so an empty table raises an error that LANVOVEXError does
             ' not wrap.
             dr = rsMain.Rows(0)
             Try
@@ -442,7 +442,7 @@ Public Class bsocietyResolution
                 EntryOpr = IIf(IsDBNull(dr("Operator")), 0, dr("Operator"))
 
             Catch ex As Exception
-                Throw VSTLError(ex, "FillProperties", gModuleName)
+                Throw LANVOVEXError(ex, "FillProperties", gModuleName)
 
             End Try
         End If
@@ -464,7 +464,7 @@ Public Class bsocietyResolution
             dr("Operator") = IIf(EntryOpr = 0, DBNull.Value, EntryOpr)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -481,7 +481,7 @@ Public Class bsocietyResolution
                 Return True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -506,7 +506,7 @@ Public Class bsocietyResolution
                 FillProperties()
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 

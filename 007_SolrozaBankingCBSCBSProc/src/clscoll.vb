@@ -164,7 +164,7 @@ Public Class bSecurityNature
             InspectionReqd = IIf(IsDBNull(dr("InspectionReqd")), 0, dr("InspectionReqd"))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
     End Sub
 
@@ -201,7 +201,7 @@ Public Class bSecurityNature
             dr("InspectionReqd") = IIf(InspectionReqd = 0, DBNull.Value, InspectionReqd)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -240,7 +240,7 @@ Public Class bSecurityNature
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -301,7 +301,7 @@ Public Class bSecurityNature
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -353,7 +353,7 @@ Public Class bSecurityNature
             End If
             dbdSecurityNature = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", gModuleName)
+            Throw LANVOVEXError(ex, "IsValid", gModuleName)
         End Try
     End Function
 
@@ -367,7 +367,7 @@ Public Class bSecurityNature
             dtrTrav = New dSecurityNature().GetList(intFrom, intTo, blnALL)
             Return dtrTrav
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
     End Function
 
@@ -476,7 +476,7 @@ Public Class bSecuritySubdetails
             Weight = IIf(IsDBNull(rsMain.Rows(0)("Weight")), 0, rsMain.Rows(0)("Weight"))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -508,7 +508,7 @@ Public Class bSecuritySubdetails
 
         Catch ex As Exception
 
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
     End Sub
 
@@ -548,7 +548,7 @@ Public Class bSecuritySubdetails
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             ' The data object is released whether or not the load throws.
             objGetRecord = Nothing
@@ -593,7 +593,7 @@ Public Class bSecuritySubdetails
             Dim inssucc As Boolean = objInsertUpdate.InsertUpdateRecord(rsMain)
             InsertUpdateRecord = inssucc
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             objInsertUpdate = Nothing
         End Try
@@ -608,7 +608,7 @@ Public Class bSecuritySubdetails
             objSecuritySubdetails = New dSecuritySubDetails
             Return objSecuritySubdetails.GetListForDisplay(pSecurityId)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetGoldSlabDetailsList", g_modName)
+            Throw LANVOVEXError(ex, "GetGoldSlabDetailsList", g_modName)
         Finally
             objSecuritySubdetails = Nothing
         End Try

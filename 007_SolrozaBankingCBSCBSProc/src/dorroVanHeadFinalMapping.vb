@@ -73,7 +73,7 @@ Public Class dorroVanHeadFinalMapping
                 SubGroupCode = CInt(IIf(IsDBNull(.Item("SubGroupCode")), 0, .Item("SubGroupCode")))
                 Status = CShort(IIf(IsDBNull(.Item("Status")), 0, .Item("Status")))
             Catch ex As Exception
-                Throw VSTLError(ex, "FillProperties", gModuleName)
+                Throw LANVOVEXError(ex, "FillProperties", gModuleName)
             End Try
         End With
     End Sub
@@ -91,7 +91,7 @@ Public Class dorroVanHeadFinalMapping
                 .Item("Status") = IIf(Status = Nothing, DBNull.Value, Status)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -105,7 +105,7 @@ Public Class dorroVanHeadFinalMapping
             FillProperties()
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
@@ -127,7 +127,7 @@ Public Class dorroVanHeadFinalMapping
             If Result = True Then FillProperties()
             Return Result
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 
@@ -136,7 +136,7 @@ Public Class dorroVanHeadFinalMapping
         Try
             ResultData = objData.GetList
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
         Return ResultData
     End Function
@@ -149,7 +149,7 @@ Public Class dorroVanHeadFinalMapping
                                            pSubGroupCode,
                                            pGroupID)
         Catch ex As Exception
-            Throw VSTLError(ex, "ExecuteDelQuery", gModuleName)
+            Throw LANVOVEXError(ex, "ExecuteDelQuery", gModuleName)
         End Try
     End Function
 

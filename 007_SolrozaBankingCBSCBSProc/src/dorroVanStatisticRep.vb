@@ -7,7 +7,7 @@ Imports Microsoft.VisualBasic
 
 ''' <summary>
 ''' Business-layer wrapper over dGLStatisticRep. Each method builds a new data object, passes its
-''' arguments on unchanged and rewraps any exception through VSTLError with this module name. Only
+''' arguments on unchanged and rewraps any exception through LANVOVEXError with this module name. Only
 ''' the two properties below persist between calls.
 ''' </summary>
 Public Class dorroVanStatisticRep
@@ -57,7 +57,7 @@ Public Class dorroVanStatisticRep
             ' previous value.
             strError = objGLRep.strErr
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSTMapGrid", g_modName)
+            Throw LANVOVEXError(ex, "GetSTMapGrid", g_modName)
         End Try
     End Function
 
@@ -73,7 +73,7 @@ Public Class dorroVanStatisticRep
             objGLRep = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ChkDuplicate", g_modName)
+            Throw LANVOVEXError(ex, "ChkDuplicate", g_modName)
         End Try
     End Function
 
@@ -94,7 +94,7 @@ Public Class dorroVanStatisticRep
             End If
             mobjRepMaster = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "objUpDateData", g_modName)
+            Throw LANVOVEXError(ex, "objUpDateData", g_modName)
         End Try
     End Function
 
@@ -115,7 +115,7 @@ Public Class dorroVanStatisticRep
             mobjRepMaster = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "DeleteRecord", g_modName)
+            Throw LANVOVEXError(ex, "DeleteRecord", g_modName)
         End Try
     End Function
 
@@ -136,7 +136,7 @@ Public Class dorroVanStatisticRep
             End If
             mobjRepMaster = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "MapUpdateData", g_modName)
+            Throw LANVOVEXError(ex, "MapUpdateData", g_modName)
         End Try
     End Function
 
@@ -153,7 +153,7 @@ Public Class dorroVanStatisticRep
                 MapDeleteRecord = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "MapDeleteRecord", g_modName)
+            Throw LANVOVEXError(ex, "MapDeleteRecord", g_modName)
         End Try
     End Function
 
@@ -172,7 +172,7 @@ Public Class dorroVanStatisticRep
             End If
             mobjRepMaster = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateManualData", g_modName)
+            Throw LANVOVEXError(ex, "UpdateManualData", g_modName)
         End Try
 
     End Function
@@ -183,7 +183,7 @@ Public Class dorroVanStatisticRep
             objGLRep = New dGLStatisticRep
             ShowChkLst = objGLRep.ShowChkLst(intRepNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "objShowChkLst", g_modName)
+            Throw LANVOVEXError(ex, "objShowChkLst", g_modName)
         End Try
     End Function
 
@@ -193,7 +193,7 @@ Public Class dorroVanStatisticRep
             objGLRep = New dGLStatisticRep
             ShowChkLstSubRep = objGLRep.ShowChkLstSubRep(intRepNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "objShowChkLst", g_modName)
+            Throw LANVOVEXError(ex, "objShowChkLst", g_modName)
         End Try
     End Function
 
@@ -203,7 +203,7 @@ Public Class dorroVanStatisticRep
             objGLRep = New dGLStatisticRep
             FillAC = objGLRep.FillAC()
         Catch ex As Exception
-            Throw VSTLError(ex, "FillAC", g_modName)
+            Throw LANVOVEXError(ex, "FillAC", g_modName)
         End Try
     End Function
 
@@ -214,7 +214,7 @@ Public Class dorroVanStatisticRep
             ShowFieldPickList = objGLRep.ShowFieldPickList(repNo)
             objGLRep = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "objShowFldpkLst", g_modName)
+            Throw LANVOVEXError(ex, "objShowFldpkLst", g_modName)
         End Try
     End Function
 
@@ -225,7 +225,7 @@ Public Class dorroVanStatisticRep
             ShowGLPLReportPickList = objGLRep.ShowGLPLReportPickList()
             objGLRep = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "objShowFldpkLst", g_modName)
+            Throw LANVOVEXError(ex, "objShowFldpkLst", g_modName)
         End Try
     End Function
 
@@ -241,7 +241,7 @@ Public Class dorroVanStatisticRep
             GetSTRepDetail = objGLRep.GetSTRepDetail(mRepNo, BranchInd, strMergeRep)
             objGLRep = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSTRepDetail", g_modName)
+            Throw LANVOVEXError(ex, "GetSTRepDetail", g_modName)
         End Try
     End Function
 
@@ -252,7 +252,7 @@ Public Class dorroVanStatisticRep
             GetStMap = objNSTMap.GetStMap(intRepNo)
             objNSTMap = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "MyGlStat", g_modName)
+            Throw LANVOVEXError(ex, "MyGlStat", g_modName)
         End Try
     End Function
 
@@ -264,7 +264,7 @@ Public Class dorroVanStatisticRep
             GetStMap1 = objNGLMap.GetStMap1(strRepNo)
             objNGLMap = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetStMap1", g_modName)
+            Throw LANVOVEXError(ex, "GetStMap1", g_modName)
         End Try
     End Function
 
@@ -274,7 +274,7 @@ Public Class dorroVanStatisticRep
             objNGLMap = New dGLStatisticRep
             GetGLFillData = objNGLMap.GetGLFillData(intRepNo)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetGLFillData", g_modName)
+            Throw LANVOVEXError(ex, "GetGLFillData", g_modName)
         End Try
 
     End Function
@@ -285,7 +285,7 @@ Public Class dorroVanStatisticRep
             objRec = New dGLStatisticRep
             getRecSet = objRec.getRecSet(strString)
         Catch ex As Exception
-            Throw VSTLError(ex, "getRecSet", g_modName)
+            Throw LANVOVEXError(ex, "getRecSet", g_modName)
         End Try
     End Function
 
@@ -304,7 +304,7 @@ Public Class dorroVanStatisticRep
                 DeleteTmpTable = False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "getRecSet", g_modName)
+            Throw LANVOVEXError(ex, "getRecSet", g_modName)
         End Try
     End Function
 
@@ -317,7 +317,7 @@ Public Class dorroVanStatisticRep
             objRec = New dGLStatisticRep
             UpdateRepInfo = objRec.UpdateRepInfo(mReportNo, mrepDate1, mRndOff, strDtArr2, mDecimalAllow)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateRepInfo", g_modName)
+            Throw LANVOVEXError(ex, "UpdateRepInfo", g_modName)
         End Try
     End Function
 
@@ -331,7 +331,7 @@ Public Class dorroVanStatisticRep
             objRec = New dGLStatisticRep
             ValidateFields = objRec.ValidateFields(vDt1, mBranchSelection, mBranchString, strNDTL, blnNDTLRequired, mRepNo, strGLPLDataE)
         Catch ex As Exception
-            Throw VSTLError(ex, "objValidFld", g_modName)
+            Throw LANVOVEXError(ex, "objValidFld", g_modName)
         End Try
 
     End Function
@@ -345,7 +345,7 @@ Public Class dorroVanStatisticRep
             objNSTMap.varWorkingDate = varWDate
             FillAnnx1 = objNSTMap.FillAnnx1(mReportNo, mrepDate1, mrepDate2, msFlexEntry, mBranchSelection, mTmpTable, lngRndBy, mWoDecimal)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillAnnx1", g_modName)
+            Throw LANVOVEXError(ex, "FillAnnx1", g_modName)
         End Try
 
     End Function
@@ -359,7 +359,7 @@ Public Class dorroVanStatisticRep
             objGLRep.varWorkingDate = varWDate
             GetCheckList = objGLRep.GetCheckList(mTableName, mReportNo, mRepDate, mBranchSelection)
         Catch ex As Exception
-            Throw VSTLError(ex, "GetCheckList", g_modName)
+            Throw LANVOVEXError(ex, "GetCheckList", g_modName)
         End Try
 
     End Function
@@ -372,7 +372,7 @@ Public Class dorroVanStatisticRep
             GetSec18Details = objObjRep.GetSec18Details(RepDt, intRepNo)
             objObjRep = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetSec18Details", g_modName)
+            Throw LANVOVEXError(ex, "GetSec18Details", g_modName)
         End Try
 
     End Function
@@ -387,7 +387,7 @@ Public Class dorroVanStatisticRep
             objGLRep = New dGLStatisticRep
             CheckNDTLData = objGLRep.CheckNDTLData(mRepNo, mStartDt, mEndDt, strNDTL, blnNDTLRequired)
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckNDTLData", g_modName)
+            Throw LANVOVEXError(ex, "CheckNDTLData", g_modName)
         End Try
     End Function
 
@@ -397,7 +397,7 @@ Public Class dorroVanStatisticRep
             objNSTMap = New dGLStatisticRep
             FillSect1824 = objNSTMap.FillSect1824(mReportNo, mrepDate1, mrepDate2, msFlexEntry, mBranchSelection, mTmpTable, lngRndBy)
         Catch ex As Exception
-            Throw VSTLError(ex, "FillSect1824", g_modName)
+            Throw LANVOVEXError(ex, "FillSect1824", g_modName)
         End Try
 
     End Function

@@ -221,7 +221,7 @@ Public Class bUserForgetPassword
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
         Return GetRecordErr
     End Function
@@ -229,7 +229,7 @@ Public Class bUserForgetPassword
     ''' <summary>
     ''' Reads only the first row. DBNull becomes 0 for numbers, "" for strings and Nothing for
     ''' dates, the reverse of FillRs. Status is Short, so a stored value outside -32768..32767 fails
-    ''' the conversion and is rethrown through VSTLError.
+    ''' the conversion and is rethrown through LANVOVEXError.
     ''' </summary>
     Private Sub FillProperties()
         Try
@@ -255,7 +255,7 @@ Public Class bUserForgetPassword
                 End With
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
 
 
         End Try
@@ -321,7 +321,7 @@ Public Class bUserForgetPassword
 
             InsertUpdateRecord = InsertUpdateRecordErr
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
             objDUserForgetPassword = Nothing
         End Try
@@ -329,14 +329,14 @@ Public Class bUserForgetPassword
 
     ''' <summary>
     ''' userCode is untyped and is handed on to the data layer as given. Errors are rethrown through
-    ''' VSTLError.
+    ''' LANVOVEXError.
     ''' </summary>
     Public Function IsUserRequestExists(ByVal userCode) As Boolean
         Dim objDUserForgetPassword As New dUserForgetPassword
         Try
             Return objDUserForgetPassword.IsUserRequestExists(userCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "IsUserRequestExists", g_modName)
+            Throw LANVOVEXError(ex, "IsUserRequestExists", g_modName)
         End Try
     End Function
 
@@ -470,7 +470,7 @@ Partial Public Class bUserTransferMst
 
     ''' <summary>
     ''' Reads Rows(0) directly, so an empty table raises an error that is rethrown through
-    ''' VSTLError.
+    ''' LANVOVEXError.
     ''' </summary>
     Private Sub FillProperties()
         Dim rsTemp As DataRow
@@ -489,7 +489,7 @@ Partial Public Class bUserTransferMst
                 mvarAcceptDate = GetDateForDB(.Rows(0)("AcceptDate"))
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", gModuleName)
+            Throw LANVOVEXError(ex, "FillProperties", gModuleName)
         End Try
 
     End Sub
@@ -515,7 +515,7 @@ Partial Public Class bUserTransferMst
                 rsTemp("AcceptDate") = GetDateForDB(mvarAcceptDate)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", gModuleName)
+            Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
     End Sub
 
@@ -537,13 +537,13 @@ Partial Public Class bUserTransferMst
             End If
             objDUserTransferMst = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", gModuleName)
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
     End Function
 
 
     ''' <summary>
-    ''' Returns the data layer's table as it is, with errors rethrown through VSTLError.
+    ''' Returns the data layer's table as it is, with errors rethrown through LANVOVEXError.
     ''' </summary>
     Public Function GetList() As DataTable
         Dim objDUserTransferMst As dUserTransferMst
@@ -553,7 +553,7 @@ Partial Public Class bUserTransferMst
             rsTemp = objDUserTransferMst.GetList
             Return rsTemp
         Catch ex As Exception
-            Throw VSTLError(ex, "GetList", gModuleName)
+            Throw LANVOVEXError(ex, "GetList", gModuleName)
         Finally
             ' Return has already taken the table reference, so clearing the local here does not
             ' change what the caller receives.
@@ -566,7 +566,7 @@ Partial Public Class bUserTransferMst
 
     ''' <summary>
     ''' Update mode needs an earlier successful GetRecord. rsMain starts as Nothing, so without one,
-    ''' reading Rows(0) fails and the error is rethrown through VSTLError.
+    ''' reading Rows(0) fails and the error is rethrown through LANVOVEXError.
     ''' </summary>
     Public Function InsertUpdateRecord(ByRef UpdateMode As Enums.EnumClass.DataUpdateEnum) As Boolean
         Dim rsTemp As DataRow
@@ -584,7 +584,7 @@ Partial Public Class bUserTransferMst
             If (UpdateMode = Enums.EnumClass.DataUpdateEnum.InsertDataMode) Then
                 ' As with the forgotten-password insert, this relies on (0, 0) matching no row, so
                 ' that rsMain becomes the data layer's empty table. If the data layer gives
-                ' Nothing, NewRow below fails and the error is rethrown through VSTLError.
+                ' Nothing, NewRow below fails and the error is rethrown through LANVOVEXError.
                 GetRecord(0, 0)
             End If
 
@@ -606,7 +606,7 @@ Partial Public Class bUserTransferMst
             Return blnResult
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", gModuleName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
     End Function
 

@@ -128,7 +128,7 @@ Module prtDataProcess
             End If
             ' For 12345678.90 the steps give ONE CRORE TWENTY THREE LAC(S) FORTY FIVE THOUSAND SIX
             ' HUNDRED SEVENTY EIGHT AND PAISE NINETY ONLY. A negative amount leaves a negative
-            ' value here, which falls outside the word tables and is rethrown through VSTLError.
+            ' value here, which falls outside the word tables and is rethrown through LANVOVEXError.
             Digit26000 = CInt(Digit)
             hd26000 = "ONLY."
             ' Zero paise ends with ONLY.; if no rupee words were written either, the whole result
@@ -156,7 +156,7 @@ Module prtDataProcess
             Rupees26000(Length1, Length2, Rupees1, fDigit26000, Digit26000, rLn26000, hd26000, hSt26000, Figures, word26000)
             RupeesTmp = Rupees1
         Catch ex As Exception
-            Throw VSTLError(ex, "Rupees", ModName)
+            Throw LANVOVEXError(ex, "Rupees", ModName)
         End Try
         Return RupeesTmp
     End Function
@@ -191,12 +191,12 @@ Module prtDataProcess
             If Len(RupeesTmp) < rLn And Len(RupeesTmp + hSt) > rLn Then RupeesTmp = Left(RupeesTmp & Space(rLn), rLn)
             RupeesTmp = RupeesTmp + hSt
         Catch ex As Exception
-            Throw VSTLError(ex, "Rupees2600", ModName)
+            Throw LANVOVEXError(ex, "Rupees2600", ModName)
         End Try
     End Sub
 
     ''' <summary>
-    ''' Module name passed to VSTLError by every procedure in this module.
+    ''' Module name passed to LANVOVEXError by every procedure in this module.
     ''' </summary>
     Public ModName As String
 
@@ -227,7 +227,7 @@ Module prtDataProcess
                 End If
             Next
         Catch ex As Exception
-            Throw VSTLError(ex, "SetValueFromFiled", ModName)
+            Throw LANVOVEXError(ex, "SetValueFromFiled", ModName)
         Finally
         End Try
     End Function
@@ -267,7 +267,7 @@ Module prtDataProcess
                 End Select
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "getBrnDetails", ModName)
+            Throw LANVOVEXError(ex, "getBrnDetails", ModName)
         Finally
             mBranchMaster = Nothing
         End Try
@@ -301,7 +301,7 @@ Module prtDataProcess
                 Next
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "getgurantee", ModName)
+            Throw LANVOVEXError(ex, "getgurantee", ModName)
         Finally
         End Try
     End Function
@@ -319,7 +319,7 @@ Module prtDataProcess
                 GetNpaReasion = ""
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetNpaReasion", ModName)
+            Throw LANVOVEXError(ex, "GetNpaReasion", ModName)
         Finally
             mNpaReasion = Nothing
         End Try
@@ -343,7 +343,7 @@ Module prtDataProcess
                 GetJointName = Reader(3)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetJointName", ModName)
+            Throw LANVOVEXError(ex, "GetJointName", ModName)
         Finally
             mJointNames = Nothing
             mBusinessCommon = Nothing

@@ -24,7 +24,7 @@ Partial Public Class uCleringTransactions
             End If
         Catch ex As Exception
             ' Errors are wrapped with the method name and g_modName and rethrown, never swallowed.
-            Throw VSTLError(ex, "GetListForSchdSlip", g_modName)
+            Throw LANVOVEXError(ex, "GetListForSchdSlip", g_modName)
         End Try
     End Function
 
@@ -42,7 +42,7 @@ Partial Public Class uCleringTransactions
             dtList = Nothing
             dClgTrans = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBank_BranchListForSlipSchd", g_modName)
+            Throw LANVOVEXError(ex, "GetBank_BranchListForSlipSchd", g_modName)
         End Try
     End Function
 
@@ -54,7 +54,7 @@ Partial Public Class uCleringTransactions
             vRet = dClgTrans.BuildSqlStringForSchd(lgBranchId, vrBkDateClgTpLst, vrClgHsLst, vrClgType, blnInclBanksWith0Chqs, vrBkApprStr, vrBrApprStr, pCityCode, "", False, False, 0)
             Return (vRet)
         Catch ex As Exception
-            Throw VSTLError(ex, "BuildSqlStringForSchd", g_modName)
+            Throw LANVOVEXError(ex, "BuildSqlStringForSchd", g_modName)
         End Try
     End Function
 
@@ -71,7 +71,7 @@ Partial Public Class uCleringTransactions
                 GetListToPrepareLots = dtList
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToPrepareLots", g_modName)
+            Throw LANVOVEXError(ex, "GetListToPrepareLots", g_modName)
         End Try
     End Function
 
@@ -180,7 +180,7 @@ Partial Public Class uCleringTransactions
             bLot = Nothing
             dBr = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateLotEntry", g_modName)
+            Throw LANVOVEXError(ex, "GenerateLotEntry", g_modName)
         End Try
     End Function
 
@@ -209,7 +209,7 @@ Partial Public Class uCleringTransactions
             End If
             mCities = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLotSize", g_modName)
+            Throw LANVOVEXError(ex, "GetLotSize", g_modName)
         End Try
     End Function
 
@@ -281,7 +281,7 @@ Partial Public Class uCleringTransactions
             mCities = Nothing
             bBr = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "ProceedForPosting_Cr", g_modName)
+            Throw LANVOVEXError(ex, "ProceedForPosting_Cr", g_modName)
         End Try
     End Function
 
@@ -298,7 +298,7 @@ Partial Public Class uCleringTransactions
                 GetBranchWiseTotalListForPost_Cr = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBranchWiseTotalListForPost_Cr", g_modName)
+            Throw LANVOVEXError(ex, "GetBranchWiseTotalListForPost_Cr", g_modName)
         End Try
     End Function
 
@@ -335,7 +335,7 @@ Partial Public Class uCleringTransactions
                 ErrorStr = GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0306") & "|"
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "PostClearingThruServiceBrGlobally", g_modName)
+            Throw LANVOVEXError(ex, "PostClearingThruServiceBrGlobally", g_modName)
         End Try
     End Function
 
@@ -370,7 +370,7 @@ Partial Public Class uCleringTransactions
                 ErrorStr = GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0306") & "|"
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "ReleaseClearingThruServiceBrGlobally", g_modName)
+            Throw LANVOVEXError(ex, "ReleaseClearingThruServiceBrGlobally", g_modName)
         End Try
     End Function
 
@@ -388,7 +388,7 @@ Partial Public Class uCleringTransactions
                 GetBranchWiseLockTransactionsList = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetBranchWiseLockTransactionsList", g_modName)
+            Throw LANVOVEXError(ex, "GetBranchWiseLockTransactionsList", g_modName)
         End Try
     End Function
 

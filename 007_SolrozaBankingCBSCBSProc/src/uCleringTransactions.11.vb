@@ -99,7 +99,7 @@ Partial Public Class uCleringTransactions
             strRtnValidVchrData = strRtnValidVoucherData
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ProcessingClgThroughFileData", g_modName)
+            Throw LANVOVEXError(ex, "ProcessingClgThroughFileData", g_modName)
         End Try
 
 
@@ -159,7 +159,7 @@ Partial Public Class uCleringTransactions
 
             MarkEntriesThroughFileData = True
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkEntriesThroughFileData", g_modName)
+            Throw LANVOVEXError(ex, "MarkEntriesThroughFileData", g_modName)
         End Try
 
 
@@ -215,7 +215,7 @@ Partial Public Class uCleringTransactions
             End If
 
         Catch ex As System.Exception
-            Throw VSTLError(ex, "GetListForSpecifiedCritierias", g_modName)
+            Throw LANVOVEXError(ex, "GetListForSpecifiedCritierias", g_modName)
         End Try
     End Function
 
@@ -235,7 +235,7 @@ Partial Public Class uCleringTransactions
             GetReturnCharges = pRetPostage
             objCurrency = Nothing
         Catch ex As System.Exception
-            Throw VSTLError(ex, "GetReturnCharges", g_modName)
+            Throw LANVOVEXError(ex, "GetReturnCharges", g_modName)
         End Try
 
     End Function
@@ -253,7 +253,7 @@ Partial Public Class uCleringTransactions
             GetReturnPostage = pRetPostage
             objCurrency = Nothing
         Catch ex As System.Exception
-            Throw VSTLError(ex, "GetReturnPostage", g_modName)
+            Throw LANVOVEXError(ex, "GetReturnPostage", g_modName)
         End Try
 
     End Function
@@ -275,7 +275,7 @@ Partial Public Class uCleringTransactions
                 Return Nothing
             End If
         Catch ex As System.Exception
-            Throw VSTLError(ex, "GetClearingStatusListCityWise", g_modName)
+            Throw LANVOVEXError(ex, "GetClearingStatusListCityWise", g_modName)
         End Try
 
 
@@ -295,7 +295,7 @@ Partial Public Class uCleringTransactions
                 Return Nothing
             End If
         Catch ex As System.Exception
-            Throw VSTLError(ex, "GetClearingStatusListBrWise", g_modName)
+            Throw LANVOVEXError(ex, "GetClearingStatusListBrWise", g_modName)
         End Try
 
 
@@ -317,7 +317,7 @@ Partial Public Class uCleringTransactions
                 Return Nothing
             End If
         Catch ex As System.Exception
-            Throw VSTLError(ex, "GetListToChangeClearingType", g_modName)
+            Throw LANVOVEXError(ex, "GetListToChangeClearingType", g_modName)
         End Try
 
 
@@ -356,7 +356,7 @@ Partial Public Class uCleringTransactions
             Next
 
         Catch ex As System.Exception
-            Throw VSTLError(ex, "MarkClearingTypeChange", g_modName)
+            Throw LANVOVEXError(ex, "MarkClearingTypeChange", g_modName)
         End Try
 
 
@@ -384,7 +384,7 @@ Partial Public Class uCleringTransactions
             End With
             objMemo = Nothing
         Catch ex As System.Exception
-            Throw VSTLError(ex, "MarkNarrationRemarks", g_modName)
+            Throw LANVOVEXError(ex, "MarkNarrationRemarks", g_modName)
         End Try
 
     End Function
@@ -422,7 +422,7 @@ Partial Public Class uCleringTransactions
             objTrnLoan = Nothing
 
         Catch ex As System.Exception
-            Throw VSTLError(ex, "UpdateTrnLoanDetails", g_modName)
+            Throw LANVOVEXError(ex, "UpdateTrnLoanDetails", g_modName)
         End Try
     End Function
 
@@ -451,7 +451,7 @@ Partial Public Class uCleringTransactions
             End If
             objLoan = Nothing
         Catch ex As System.Exception
-            Throw VSTLError(ex, "DeleteLoanDetails", g_modName)
+            Throw LANVOVEXError(ex, "DeleteLoanDetails", g_modName)
         End Try
     End Function
 
@@ -475,7 +475,7 @@ Partial Public Class uCleringTransactions
             Return ClgDescr
 
         Catch ex As System.Exception
-            Throw VSTLError(ex, "GetClearingTypeDescr", g_modName)
+            Throw LANVOVEXError(ex, "GetClearingTypeDescr", g_modName)
         End Try
 
     End Function

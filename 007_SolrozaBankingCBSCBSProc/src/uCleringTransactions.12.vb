@@ -21,7 +21,7 @@ Partial Public Class uCleringTransactions
             objBranch = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsTrnOfOtherCity", g_modName)
+            Throw LANVOVEXError(ex, "IsTrnOfOtherCity", g_modName)
         End Try
         Return retVal
     End Function
@@ -32,7 +32,7 @@ Partial Public Class uCleringTransactions
             IsFirstTrnEntryofTheAc = objData.IsFirstTrnEntryofTheAc(dblAcNo)
             objData = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "IsFirstTrnEntryofTheAc", g_modName)
+            Throw LANVOVEXError(ex, "IsFirstTrnEntryofTheAc", g_modName)
         End Try
     End Function
 
@@ -61,7 +61,7 @@ Partial Public Class uCleringTransactions
             End If
             objAccTyp = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "isTrnValidForFirstEntry", g_modName)
+            Throw LANVOVEXError(ex, "isTrnValidForFirstEntry", g_modName)
         End Try
     End Function
 
@@ -81,7 +81,7 @@ Partial Public Class uCleringTransactions
             End If
             objAccType = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "isTrnValidDuringNewAcPeriod", g_modName)
+            Throw LANVOVEXError(ex, "isTrnValidDuringNewAcPeriod", g_modName)
         End Try
     End Function
 
@@ -108,7 +108,7 @@ Partial Public Class uCleringTransactions
             End If
             objAccount = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "isNewAcPeriod", g_modName)
+            Throw LANVOVEXError(ex, "isNewAcPeriod", g_modName)
         End Try
     End Function
 
@@ -127,7 +127,7 @@ Partial Public Class uCleringTransactions
             dtCityMast = Nothing
             objCityMast = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "getSelfBankCode", g_modName)
+            Throw LANVOVEXError(ex, "getSelfBankCode", g_modName)
         End Try
     End Function
 #End Region
@@ -155,7 +155,7 @@ Partial Public Class uCleringTransactions
             objTrnLoan = Nothing
             objLoan = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "LoanReturnEffects", g_modName)
+            Throw LANVOVEXError(ex, "LoanReturnEffects", g_modName)
         End Try
     End Function
     Private Function ReverseRDInstlEffects() As Boolean
@@ -166,7 +166,7 @@ Partial Public Class uCleringTransactions
                                                                 ValueDate, Amount, ReturnCharges)
             objDepMast = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "ReverseRDInstlEffects", g_modName)
+            Throw LANVOVEXError(ex, "ReverseRDInstlEffects", g_modName)
         End Try
     End Function
 #End Region
@@ -298,7 +298,7 @@ x:
             objAcctType = Nothing
             objLoan = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "setLoanRecValues", g_modName)
+            Throw LANVOVEXError(ex, "setLoanRecValues", g_modName)
         End Try
     End Function
 #End Region
@@ -317,7 +317,7 @@ x:
             End If
             objBusiness = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkUsedAmountInDisbSchd", g_modName)
+            Throw LANVOVEXError(ex, "MarkUsedAmountInDisbSchd", g_modName)
         End Try
     End Function
 #End Region
@@ -336,7 +336,7 @@ x:
             If dtList.Rows.Count <> 0 Then Return dtList
             Return Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForTrnCorrection_Deletion", g_modName)
+            Throw LANVOVEXError(ex, "GetListForTrnCorrection_Deletion", g_modName)
         End Try
     End Function
 #End Region
@@ -376,7 +376,7 @@ x:
             End If
             objBankPara = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "setMyTrnOption", g_modName)
+            Throw LANVOVEXError(ex, "setMyTrnOption", g_modName)
         End Try
     End Function
 #End Region
@@ -406,7 +406,7 @@ x:
             End If
             objTrans = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkForDeletion", g_modName)
+            Throw LANVOVEXError(ex, "MarkForDeletion", g_modName)
         End Try
     End Function
     Private Function isValidForDeleteMarking() As Boolean
@@ -426,7 +426,7 @@ x:
             End If
             objUser = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "isValidForDeleteMarking", g_modName)
+            Throw LANVOVEXError(ex, "isValidForDeleteMarking", g_modName)
         End Try
     End Function
 #End Region
@@ -518,7 +518,7 @@ x:
                 DeleteFlag = .DeleteFlag
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "setValuesToOwnObject", g_modName)
+            Throw LANVOVEXError(ex, "setValuesToOwnObject", g_modName)
         End Try
     End Function
 #End Region
@@ -533,7 +533,7 @@ x:
             If dtList.Rows.Count <> 0 Then Return dtList
             Return Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForUnlockBankBranch", g_modName)
+            Throw LANVOVEXError(ex, "GetListForUnlockBankBranch", g_modName)
         End Try
     End Function
 
@@ -581,7 +581,7 @@ x:
             objLoanRepSch = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateLoanFromReleaseClearing", g_modName)
+            Throw LANVOVEXError(ex, "UpdateLoanFromReleaseClearing", g_modName)
         End Try
     End Function
 #End Region

@@ -152,7 +152,7 @@ Partial Public Class uCleringTransactions
 
             objICC = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateInwardChequesReleaseClearing", g_modName)
+            Throw LANVOVEXError(ex, "UpdateInwardChequesReleaseClearing", g_modName)
         Finally
             objTrn = Nothing
             objBr = Nothing
@@ -191,7 +191,7 @@ Partial Public Class uCleringTransactions
 
             objOccObcReceive = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateOutwardReceiveChqsReleaseClearing", g_modName)
+            Throw LANVOVEXError(ex, "UpdateOutwardReceiveChqsReleaseClearing", g_modName)
         End Try
     End Function
 
@@ -219,7 +219,7 @@ Partial Public Class uCleringTransactions
 
             objibc = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateInwardBillsFromReleaseClearing", g_modName)
+            Throw LANVOVEXError(ex, "UpdateInwardBillsFromReleaseClearing", g_modName)
         End Try
     End Function
 
@@ -280,7 +280,7 @@ Partial Public Class uCleringTransactions
             objChgCalc = Nothing
             objDailyTrn = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "RevertInwardRtn_Deletion_Effects", g_modName)
+            Throw LANVOVEXError(ex, "RevertInwardRtn_Deletion_Effects", g_modName)
         End Try
     End Function
 
@@ -343,7 +343,7 @@ Partial Public Class uCleringTransactions
 
             GenerateGL_CrDr_IwdReturnEntriesWhilePosting = True
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateGL_CrDr_IwdReturnEntriesWhilePosting", g_modName)
+            Throw LANVOVEXError(ex, "GenerateGL_CrDr_IwdReturnEntriesWhilePosting", g_modName)
         End Try
     End Function
 
@@ -403,7 +403,7 @@ Partial Public Class uCleringTransactions
             rsAc = Nothing
             objAcc = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidAcForPosting_Credit", g_modName)
+            Throw LANVOVEXError(ex, "IsValidAcForPosting_Credit", g_modName)
         End Try
     End Function
 

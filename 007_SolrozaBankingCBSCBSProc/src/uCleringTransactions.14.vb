@@ -19,7 +19,7 @@ Partial Public Class uCleringTransactions
             TempArr = Split(ServiceTaxVouchInfo, "|")
             ' The trailing "|" leaves an empty last element, so a final record without it is
             ' skipped. A record with fewer than six fields raises an index error, rethrown through
-            ' VSTLError.
+            ' LANVOVEXError.
             For I = 0 To UBound(TempArr) - 1 'Last Array is Empty
                 ChgArr = Split(TempArr(I), "^")
                 With objSTApplyLog
@@ -45,7 +45,7 @@ Partial Public Class uCleringTransactions
             objSTaxApplyLeg = Nothing
             objSTApplyLog = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "ApplyServiceTaxLog", g_modName)
+            Throw LANVOVEXError(ex, "ApplyServiceTaxLog", g_modName)
         End Try
     End Function
 
@@ -83,7 +83,7 @@ Partial Public Class uCleringTransactions
             End With
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "BalanceAvailForOutRtnChg", g_modName)
+            Throw LANVOVEXError(ex, "BalanceAvailForOutRtnChg", g_modName)
         Finally
             obj = Nothing
             ObjBankParam = Nothing
@@ -115,7 +115,7 @@ Partial Public Class uCleringTransactions
             obj = Nothing
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkPendingChgForOutRtnChg", g_modName)
+            Throw LANVOVEXError(ex, "MarkPendingChgForOutRtnChg", g_modName)
         End Try
     End Function
 
@@ -131,7 +131,7 @@ Partial Public Class uCleringTransactions
             objData = New dClearingTransactions
             mOK = objData.UpdateDailyAutoForSlipBooking(ClgAuto, mClgTrnDate, mDailyAuto, mDailyTrnDate, mBranchCode)
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateDailyAutoForSlipBooking", g_modName)
+            Throw LANVOVEXError(ex, "UpdateDailyAutoForSlipBooking", g_modName)
         End Try
         Return mOK
     End Function
@@ -452,7 +452,7 @@ Partial Public Class uCleringTransactions
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateInterestRecPayVoucher", g_modName)
+            Throw LANVOVEXError(ex, "GenerateInterestRecPayVoucher", g_modName)
         Finally
             Obj = Nothing
             ObjAcType = Nothing
@@ -482,7 +482,7 @@ Partial Public Class uCleringTransactions
                 End If
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "sSaveDailyTrn", g_modName)
+            Throw LANVOVEXError(ex, "sSaveDailyTrn", g_modName)
         Finally
             objDailyTrans = Nothing
         End Try

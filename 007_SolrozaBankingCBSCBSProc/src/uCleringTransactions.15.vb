@@ -250,7 +250,7 @@ Partial Public Class uCleringTransactions
             sSaveDailyTrn(objDailyTrn)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "subGenVoucher", g_modName)
+            Throw LANVOVEXError(ex, "subGenVoucher", g_modName)
         Finally
         End Try
     End Sub
@@ -275,7 +275,7 @@ Partial Public Class uCleringTransactions
             End If
             objTrnLoanDetails = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateTrnLoanDetailsForRecPay", g_modName)
+            Throw LANVOVEXError(ex, "UpdateTrnLoanDetailsForRecPay", g_modName)
         Finally
             objTrnLoanDetails = Nothing
         End Try
@@ -364,7 +364,7 @@ Partial Public Class uCleringTransactions
                 .fBrAcTypeWise(gActype(dblAcno), gActype(dblAcno), "", False, Date.MinValue, Date.MinValue)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "ApplyDebitInterestTillDate", g_modName)
+            Throw LANVOVEXError(ex, "ApplyDebitInterestTillDate", g_modName)
         Finally
             objCCod = Nothing
             objLoanCal = Nothing
@@ -471,7 +471,7 @@ Partial Public Class uCleringTransactions
             End If
             GenerateLCPVoucher = False
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateLCPVoucher", g_modName)
+            Throw LANVOVEXError(ex, "GenerateLCPVoucher", g_modName)
         Finally
         End Try
     End Function
@@ -540,7 +540,7 @@ Partial Public Class uCleringTransactions
             End If
             GenerateLCPVoucherReturn = False
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateLCPVoucherReturn", g_modName)
+            Throw LANVOVEXError(ex, "GenerateLCPVoucherReturn", g_modName)
         Finally
             cocc = Nothing
             lcpCtrl = Nothing

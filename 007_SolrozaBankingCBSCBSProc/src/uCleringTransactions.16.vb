@@ -42,7 +42,7 @@ Partial Public Class uCleringTransactions
                 IsBalAvailableForChg = .IsPassing(0, mvarReturnOperator, "")
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "IsBalAvailableForChg", g_modName)
+            Throw LANVOVEXError(ex, "IsBalAvailableForChg", g_modName)
         Finally
             objDaily = Nothing
         End Try
@@ -274,7 +274,7 @@ Partial Public Class uCleringTransactions
             blnSamePassingUsr = False
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PassTrnForMultipleSlipClg", g_modName)
+            Throw LANVOVEXError(ex, "PassTrnForMultipleSlipClg", g_modName)
         End Try
 
     End Function
@@ -359,7 +359,7 @@ Partial Public Class uCleringTransactions
             rsMain = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RejectTrnForMultipleSlipClg", g_modName)
+            Throw LANVOVEXError(ex, "RejectTrnForMultipleSlipClg", g_modName)
         End Try
 
     End Function
@@ -593,7 +593,7 @@ Partial Public Class uCleringTransactions
             Exit Sub
 
         Catch ex As Exception
-            Throw VSTLError(ex, "subGenVoucherFORAB", "BusinessCommon")
+            Throw LANVOVEXError(ex, "subGenVoucherFORAB", "BusinessCommon")
         End Try
     End Sub
 
@@ -615,7 +615,7 @@ Partial Public Class uCleringTransactions
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateTrnClgDetails", g_modName)
+            Throw LANVOVEXError(ex, "UpdateTrnClgDetails", g_modName)
         Finally
             objTrnClgDetails = Nothing
         End Try

@@ -71,7 +71,7 @@ Partial Public Class uCleringTransactions
 
         Catch ex As Exception
             ' Errors are rethrown tagged with this method and module name.
-            Throw VSTLError(ex, "UpdateLoanFromReleaseClearingNew", g_modName)
+            Throw LANVOVEXError(ex, "UpdateLoanFromReleaseClearingNew", g_modName)
 
         End Try
         Return RetunResult

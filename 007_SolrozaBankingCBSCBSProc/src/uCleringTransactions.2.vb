@@ -12,7 +12,7 @@ Partial Public Class uCleringTransactions
 
     ''' <summary>
     ''' Copies the current drMain row into this object's fields. Every column named here must exist
-    ''' in drMain, or the read fails and the error is rethrown through VSTLError.
+    ''' in drMain, or the read fails and the error is rethrown through LANVOVEXError.
     ''' </summary>
     Private Sub FillProperties()
         ' IIf evaluates both branches, so each column is read twice. The Object result is
@@ -139,7 +139,7 @@ Partial Public Class uCleringTransactions
         Catch ex As Exception
             ' Wraps any failure with this routine's name and the module name, so the caller sees
             ' where the copy stopped.
-            Throw basGen.VSTLError(ex, "FillProperties", g_modName)
+            Throw basGen.LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 

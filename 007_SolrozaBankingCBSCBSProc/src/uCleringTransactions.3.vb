@@ -111,7 +111,7 @@ Partial Public Class uCleringTransactions
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         Finally
         End Try
     End Sub
@@ -187,7 +187,7 @@ Partial Public Class uCleringTransactions
 
             objTrans = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRecord", g_modName)
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
         End Try
 
@@ -297,7 +297,7 @@ Partial Public Class uCleringTransactions
             objNum = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateRecord", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
         Finally
 
         End Try
@@ -349,7 +349,7 @@ Partial Public Class uCleringTransactions
             BaseType = gBaseType(AcNo)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValid", g_modName)
+            Throw LANVOVEXError(ex, "IsValid", g_modName)
         End Try
     End Function
 

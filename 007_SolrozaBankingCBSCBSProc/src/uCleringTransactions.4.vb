@@ -276,7 +276,7 @@ ExitLine:
         Catch ex As System.Exception
             ' Any exception is wrapped with this module's name and rethrown, so the function never
             ' returns normally after one.
-            Throw VSTLError(ex, "isValidGeneral", g_modName)
+            Throw LANVOVEXError(ex, "isValidGeneral", g_modName)
         End Try
     End Function
 #End Region
@@ -318,7 +318,7 @@ ExitLine:
 
 
         Catch ex As System.Exception
-            Throw VSTLError(ex, "IsValidMultipleCredit", g_modName)
+            Throw LANVOVEXError(ex, "IsValidMultipleCredit", g_modName)
         End Try
     End Function
 #End Region
@@ -364,7 +364,7 @@ Public Function IsValidAccount(ByVal dblAcNo As Double, Optional ByRef SerialNum
                 shtSerialNumber = 0
             Else
                 ' A non-numeric serial number becomes 0 and is then treated as a plain account.
-                ' Values beyond the Short range throw and surface through VSTLError.
+                ' Values beyond the Short range throw and surface through LANVOVEXError.
                 shtSerialNumber = CShort(Val(SerialNumber))
             End If
             blnIsValid = .GetRecord(dblAcNo, shtSerialNumber, 0, 0, True, True)
@@ -501,7 +501,7 @@ errhand:
         End With
 
         Catch ex As System.Exception
-            Throw VSTLError(ex, "IsValidAccount", g_modName)
+            Throw LANVOVEXError(ex, "IsValidAccount", g_modName)
         End Try
     End Function
 
@@ -552,7 +552,7 @@ errhand:
             End With
 
         Catch ex As System.Exception
-            Throw VSTLError(ex, "AddMultipleCrTrns", g_modName)
+            Throw LANVOVEXError(ex, "AddMultipleCrTrns", g_modName)
         End Try
     End Function
     Function MarkSetComplete() As Boolean
@@ -560,7 +560,7 @@ errhand:
         Try
             Exit Function
         Catch ex As System.Exception
-            Throw VSTLError(ex, "MarkSetComplete", g_modName)
+            Throw LANVOVEXError(ex, "MarkSetComplete", g_modName)
         End Try
     End Function
     Public Function Lock_UnLockBankBranch(ByVal blnLock As Boolean, ByRef EnForPostCr As ClearingPostCreditEnum, ByVal BranchID As Integer, ByVal ClgBank As Integer, Optional ByRef ClgBranch As Object = Nothing) As Boolean
@@ -577,7 +577,7 @@ errhand:
 
             obj = Nothing
         Catch ex As System.Exception
-            Throw VSTLError(ex, "Lock_UnLockBankBranch", g_modName)
+            Throw LANVOVEXError(ex, "Lock_UnLockBankBranch", g_modName)
         End Try
     End Function
     Public Function GetNormalClearingList(ByVal BranchID As Integer, ByRef EnForPosting_Cr As ClearingPostCreditEnum) As DataTable
@@ -599,7 +599,7 @@ errhand:
 
 
         Catch ex As System.Exception
-            Throw VSTLError(ex, "GetNormalClearingList", g_modName)
+            Throw LANVOVEXError(ex, "GetNormalClearingList", g_modName)
         End Try
 
     End Function

@@ -55,7 +55,7 @@ Partial Public Class uCleringTransactions
             rsTemp = Nothing
             objVoucher = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUnAuthorisedListForDayEnd", g_modName)
+            Throw LANVOVEXError(ex, "GetUnAuthorisedListForDayEnd", g_modName)
         End Try
     End Function
 
@@ -73,7 +73,7 @@ Partial Public Class uCleringTransactions
                 Return Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetLockTransactionsList", g_modName)
+            Throw LANVOVEXError(ex, "GetLockTransactionsList", g_modName)
         End Try
     End Function
 
@@ -251,7 +251,7 @@ Partial Public Class uCleringTransactions
 ErrorLine:
 
         Catch ex As Exception
-            Throw VSTLError(ex, "PassTrn", g_modName)
+            Throw LANVOVEXError(ex, "PassTrn", g_modName)
         Finally
 
             blnPass = False : blnReject = False : blnSamePassingUsr = False
@@ -336,7 +336,7 @@ ErrorLine:
             blnReject = False
 
         Catch ex As Exception
-            Throw VSTLError(ex, "RejectTrn", g_modName)
+            Throw LANVOVEXError(ex, "RejectTrn", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -457,7 +457,7 @@ ErrorLine:
             rsBm = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "Generate_GL_Voucher", g_modName)
+            Throw LANVOVEXError(ex, "Generate_GL_Voucher", g_modName)
         End Try
     End Function
 
@@ -478,7 +478,7 @@ ErrorLine:
                 Return Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetIndividualListForPosting_Cr", g_modName)
+            Throw LANVOVEXError(ex, "GetIndividualListForPosting_Cr", g_modName)
         End Try
     End Function
 
@@ -506,7 +506,7 @@ ErrorLine:
             End If
             dtClgTrn = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForPosting_Cr", g_modName)
+            Throw LANVOVEXError(ex, "GetListForPosting_Cr", g_modName)
         End Try
     End Function
 

@@ -229,7 +229,7 @@ Partial Public Class uCleringTransactions
             End With
             Return rtnVal
         Catch excp As Exception
-            Throw VSTLError(excp, "InsertMultiple_Cr_In_Daily", g_modName)
+            Throw LANVOVEXError(excp, "InsertMultiple_Cr_In_Daily", g_modName)
         Finally
             If dtBank IsNot Nothing Then
                 dtBank.Rows.Clear()
@@ -323,7 +323,7 @@ Partial Public Class uCleringTransactions
                 End If
             End If
         Catch exp As Exception
-            Throw VSTLError(exp, "Post_ReleaseIndividualClearing", g_modName)
+            Throw LANVOVEXError(exp, "Post_ReleaseIndividualClearing", g_modName)
         End Try
     End Function
 

@@ -285,7 +285,7 @@ Label:
         Catch ex As Exception
             ' Every error is wrapped with the method and module name and rethrown, so callers
             ' never get a False return for an exception.
-            Throw VSTLError(ex, "ReleaseClearing", g_modName)
+            Throw LANVOVEXError(ex, "ReleaseClearing", g_modName)
         End Try
     End Function
 
@@ -348,7 +348,7 @@ NextRec:
             GetTransactionListForQry = Nothing
 Lbl:
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTransactionListForQry", g_modName)
+            Throw LANVOVEXError(ex, "GetTransactionListForQry", g_modName)
         End Try
         Exit Function
     End Function
@@ -367,7 +367,7 @@ Lbl:
                 GetListToMarkReturn = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListToMarkReturn", g_modName)
+            Throw LANVOVEXError(ex, "GetListToMarkReturn", g_modName)
         End Try
     End Function
 End Class

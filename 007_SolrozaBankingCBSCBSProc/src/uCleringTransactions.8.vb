@@ -484,7 +484,7 @@ LABBEL:
             oBIBC = Nothing
 
         Catch exc As Exception
-            Throw VSTLError(exc, ThisFunction, g_modName)
+            Throw LANVOVEXError(exc, ThisFunction, g_modName)
 
         Finally
             oAlert = Nothing

@@ -160,7 +160,7 @@ Partial Public Class uCleringTransactions
             objTran = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "DailyInsForPartyDrClgAmt_Return", g_modName)
+            Throw LANVOVEXError(ex, "DailyInsForPartyDrClgAmt_Return", g_modName)
         End Try
     End Function
 
@@ -326,7 +326,7 @@ Partial Public Class uCleringTransactions
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "DailyInsForPartyDrChgAmt_Return", g_modName)
+            Throw LANVOVEXError(ex, "DailyInsForPartyDrChgAmt_Return", g_modName)
         End Try
     End Function
 
@@ -430,7 +430,7 @@ Partial Public Class uCleringTransactions
             objBranch = Nothing
             objCities = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "DailyInsForGLCrTotalClgAmt_Return", g_modName)
+            Throw LANVOVEXError(ex, "DailyInsForGLCrTotalClgAmt_Return", g_modName)
         End Try
     End Function
 
@@ -447,7 +447,7 @@ Partial Public Class uCleringTransactions
                 .BranchCode = BranchCode
                 .AcNo = vPLChargesAc
                 ' crTotalRtnChgAmt is an Object converted on assignment under Option Strict Off. A
-                ' value that cannot convert to a number throws and is rethrown through VSTLError.
+                ' value that cannot convert to a number throws and is rethrown through LANVOVEXError.
                 .Amount = crTotalRtnChgAmt
                 .VoucherType = VoucherTypesEnum.Debit
                 .VoucherTakenFrom = ModuleTypesEnum.Clearing
@@ -477,7 +477,7 @@ Partial Public Class uCleringTransactions
             objTran = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "DailyInsForPLCrTotalChgAmt_Return", g_modName)
+            Throw LANVOVEXError(ex, "DailyInsForPLCrTotalChgAmt_Return", g_modName)
         End Try
     End Function
     Public Function GetAlreadyReturnMarkedList(ByVal iBranchId As Integer, ByVal vrClgDate As Object, ByVal iClgTp As Short, ByVal lgClgBank As Integer, ByVal lgClgBranch As Integer) As DataTable
@@ -495,7 +495,7 @@ Partial Public Class uCleringTransactions
                 GetAlreadyReturnMarkedList = Nothing
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAlreadyReturnMarkedList", g_modName)
+            Throw LANVOVEXError(ex, "GetAlreadyReturnMarkedList", g_modName)
         End Try
     End Function
 
@@ -527,7 +527,7 @@ Partial Public Class uCleringTransactions
             End With
             ObjMultipleChq = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "InsertUpdateForMultipleCheques", g_modName)
+            Throw LANVOVEXError(ex, "InsertUpdateForMultipleCheques", g_modName)
         End Try
     End Function
 
@@ -589,7 +589,7 @@ Partial Public Class uCleringTransactions
 
             PassTrnGlobally = True
         Catch ex As Exception
-            Throw VSTLError(ex, "PassTrnGlobally", g_modName)
+            Throw LANVOVEXError(ex, "PassTrnGlobally", g_modName)
         End Try
     End Function
 

@@ -4,7 +4,7 @@ Imports Solroza.Banking.CBS.CBSData
 Imports System.Text
 
 Partial Public Class uDailyTransactions
-    Inherits Solroza.Banking.CBS.BussBase.BusinessCommon
+    Inherits Solroza.Banking.CBS.CBSProc.BusinessCommon
 
 #Region "Properties"
 
@@ -136,7 +136,7 @@ Partial Public Class uDailyTransactions
                 End If
             Next
         Catch ex As Exception
-            Throw VSTLError(ex, "GetClgDetails", g_modName)
+            Throw LANVOVEXError(ex, "GetClgDetails", g_modName)
         End Try
     End Function
 
@@ -165,7 +165,7 @@ Partial Public Class uDailyTransactions
             GetClgDetails = True
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetClgDetails", g_modName)
+            Throw LANVOVEXError(ex, "GetClgDetails", g_modName)
         End Try
     End Function
 
@@ -184,7 +184,7 @@ Partial Public Class uDailyTransactions
             GetGovtDetails = True
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetGovtDetails", g_modName)
+            Throw LANVOVEXError(ex, "GetGovtDetails", g_modName)
         End Try
     End Function
 
@@ -204,7 +204,7 @@ Partial Public Class uDailyTransactions
             GetUtilityDetails = True
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetUtilityDetails", g_modName)
+            Throw LANVOVEXError(ex, "GetUtilityDetails", g_modName)
         End Try
     End Function
 
@@ -258,7 +258,7 @@ Partial Public Class uDailyTransactions
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetRemitDetails", g_modName)
+            Throw LANVOVEXError(ex, "GetRemitDetails", g_modName)
         Finally
             ' This assignment sets the value returned on a normal exit. The result is
             ' remitProceed, which is True unless the remittance lookup failed.
@@ -295,7 +295,7 @@ Partial Public Class uDailyTransactions
             End If
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "GetIBITDetails", g_modName)
+            Throw LANVOVEXError(ex, "GetIBITDetails", g_modName)
         End Try
     End Function
 
@@ -428,7 +428,7 @@ Partial Public Class uDailyTransactions
                 End With
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "AddNewDeposit", g_modName)
+            Throw LANVOVEXError(ex, "AddNewDeposit", g_modName)
         End Try
     End Function
 

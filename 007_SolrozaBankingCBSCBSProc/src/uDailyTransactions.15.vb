@@ -276,7 +276,7 @@ Partial Public Class uDailyTransactions
         Catch ex As Exception
             ' All errors are rethrown wrapped with the method and module name. Expected
             ' failures instead return False, with a message appended to ErrorStr.
-            Throw VSTLError(ex, "GenerateComm_ExchgVch", g_modName)
+            Throw LANVOVEXError(ex, "GenerateComm_ExchgVch", g_modName)
         End Try
     End Function
 
@@ -306,7 +306,7 @@ Partial Public Class uDailyTransactions
             TokenID = 0
             ValueDate = DBNull.Value
         Catch ex As Exception
-            Throw VSTLError(ex, "ClearSpecificValues", g_modName)
+            Throw LANVOVEXError(ex, "ClearSpecificValues", g_modName)
         End Try
     End Sub
 
@@ -318,7 +318,7 @@ Partial Public Class uDailyTransactions
             oTokenMast = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ReleaseToken", g_modName)
+            Throw LANVOVEXError(ex, "ReleaseToken", g_modName)
 
         End Try
     End Function
@@ -335,7 +335,7 @@ Partial Public Class uDailyTransactions
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "LiveCashierWindow", g_modName)
+            Throw LANVOVEXError(ex, "LiveCashierWindow", g_modName)
         Finally
             oBrnCounterOption = Nothing
         End Try
@@ -349,7 +349,7 @@ Partial Public Class uDailyTransactions
             Return odDailyTrans.GetAutoNoListByScrollID(vTrnDate, lgBranchId, lgScrollID, tAuthoStat, False)
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetAutoNoListByScrollID", g_modName)
+            Throw LANVOVEXError(ex, "GetAutoNoListByScrollID", g_modName)
         Finally
             odDailyTrans = Nothing
         End Try
@@ -391,7 +391,7 @@ Partial Public Class uDailyTransactions
             Return odtTrnLst
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GetTrnLstForTransferByScroll", g_modName)
+            Throw LANVOVEXError(ex, "GetTrnLstForTransferByScroll", g_modName)
         Finally
             odDailyTrans = Nothing
             oTrnRemitDtl = Nothing
@@ -428,7 +428,7 @@ Partial Public Class uDailyTransactions
             IsValidDebitMaxSlipAmount = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidDebitMaxSLipAmount", g_modName)
+            Throw LANVOVEXError(ex, "IsValidDebitMaxSLipAmount", g_modName)
         End Try
     End Function
 End Class

@@ -1658,7 +1658,7 @@ Block:
         Catch ex As Exception
             ' Any exception is rethrown wrapped with this method's name. Lines already inserted
             ' are not removed here.
-            Throw basGen.VSTLError(ex, "SaveDepositTransaction", g_modName)
+            Throw basGen.LANVOVEXError(ex, "SaveDepositTransaction", g_modName)
         Finally
             objAccount = Nothing
         End Try

@@ -18,7 +18,7 @@ Partial Public Class uDailyTransactions
             CheckDDPaidInAuthorisedLst = objTrans.CheckDDPaidInUnAuthorisedLst(lgRemitBr, sInstrAlpha, lgInstrNo)
             objTrans = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckDDPaidInAuthorisedLst", g_modName)
+            Throw LANVOVEXError(ex, "CheckDDPaidInAuthorisedLst", g_modName)
         End Try
     End Function
 
@@ -73,7 +73,7 @@ Partial Public Class uDailyTransactions
             IsValidHOPayment = lCheck
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidHOPayment", g_modName)
+            Throw LANVOVEXError(ex, "IsValidHOPayment", g_modName)
         End Try
 
     End Function
@@ -106,7 +106,7 @@ Partial Public Class uDailyTransactions
                 .PaidDate = mvarTrnDate
 
                 ' Err.Raise throws, so a failed insert reaches the caller as the exception wrapped
-                ' by VSTLError, not as a False result.
+                ' by LANVOVEXError, not as a False result.
                 If .InsertUpdateRecord(DataUpdateEnum.NewInsert) = False Then
                     Err.Raise(-2147220503, "Solroza.Banking.CBS.CBSProc.uDailyTransactions(MarkDDPaid)", "Insert Error")
                     MarkDDPaid = False
@@ -118,7 +118,7 @@ Partial Public Class uDailyTransactions
             MarkDDPaid = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "MarkDDPaid", g_modName)
+            Throw LANVOVEXError(ex, "MarkDDPaid", g_modName)
         End Try
 
 ExitFXN:
@@ -146,7 +146,7 @@ ExitFXN:
 
             objTrans = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateUnTallyTransferBatchByOprOrNode", g_modName)
+            Throw LANVOVEXError(ex, "UpdateUnTallyTransferBatchByOprOrNode", g_modName)
         End Try
     End Function
     Public Function GetListForMultipleDepTakenFromCashier(ByVal iBranchId As Integer, ByVal vTrnDate As Object, ByVal lngCashierAuto As Integer, ByRef TrnAuthoStat As TransactionAuthoriseEnum) As DataTable
@@ -156,7 +156,7 @@ ExitFXN:
             GetListForMultipleDepTakenFromCashier = objTrans.GetListForMultipleDepTakenFromCashier(iBranchId, vTrnDate, lngCashierAuto, TrnAuthoStat)
             objTrans = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "GetListForMultipleDepTakenFromCashier", g_modName)
+            Throw LANVOVEXError(ex, "GetListForMultipleDepTakenFromCashier", g_modName)
         End Try
     End Function
     Public Function IsTokenInTrn() As Boolean
@@ -166,7 +166,7 @@ ExitFXN:
             IsTokenInTrn = objTrans.IsTokenInTrn(mvarTokenID, mvarBranchCode)
             objTrans = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "IsTokenInTrn", g_modName)
+            Throw LANVOVEXError(ex, "IsTokenInTrn", g_modName)
         End Try
     End Function
     Private Function UpdateDailyTransaction(ByVal mIndex As Integer) As Boolean
@@ -193,7 +193,7 @@ ExitFXN:
 
             Exit Function
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateDailyTransaction", g_modName)
+            Throw LANVOVEXError(ex, "UpdateDailyTransaction", g_modName)
         End Try
     End Function
 
@@ -225,7 +225,7 @@ ExitFXN:
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsRemitBrExists", g_modName)
+            Throw LANVOVEXError(ex, "IsRemitBrExists", g_modName)
         End Try
 
     End Function

@@ -518,7 +518,7 @@ IsPassing:
             Exit Function
         Catch ex As Exception
             ' Errors are wrapped with the method and module name and rethrown.
-            Throw VSTLError(ex, "IsPassing", g_modName)
+            Throw LANVOVEXError(ex, "IsPassing", g_modName)
         End Try
     End Function
 #End Region

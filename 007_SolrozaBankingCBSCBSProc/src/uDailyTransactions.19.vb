@@ -230,9 +230,9 @@ Partial Public Class uDailyTransactions
 
         Catch objException As Exception
 
-            ' VSTLError wraps the exception with the method and module name and it is rethrown.
+            ' LANVOVEXError wraps the exception with the method and module name and it is rethrown.
             ' Callers never get a False return for a failure.
-            Throw VSTLError(objException, "IsValidForBalanceShort", g_modName)
+            Throw LANVOVEXError(objException, "IsValidForBalanceShort", g_modName)
         End Try
     End Function
  
@@ -263,7 +263,7 @@ Partial Public Class uDailyTransactions
             objChargesSub = Nothing
         Catch objException As Exception
 
-            Throw VSTLError(objException, "FillDraftRelatedProperties", g_modName)
+            Throw LANVOVEXError(objException, "FillDraftRelatedProperties", g_modName)
         End Try
     End Sub
     ''' <summary>
@@ -285,7 +285,7 @@ Partial Public Class uDailyTransactions
             End If
             objChargesSubPattern = Nothing
         Catch objException As Exception
-            Throw VSTLError(objException, "FillBCPORelatedProperties", g_modName)
+            Throw LANVOVEXError(objException, "FillBCPORelatedProperties", g_modName)
         End Try
     End Sub
     ''' <summary>
@@ -314,7 +314,7 @@ Partial Public Class uDailyTransactions
             objUser = Nothing
         Catch objException As Exception
 
-            Throw VSTLError(objException, "FillAutho1and2Name", g_modName)
+            Throw LANVOVEXError(objException, "FillAutho1and2Name", g_modName)
         End Try
     End Sub
 
@@ -326,7 +326,7 @@ Partial Public Class uDailyTransactions
             objDailyTrans = Nothing
         Catch objException As Exception
 
-            Throw VSTLError(objException, "GetTotalDDIssueOrPaymentAmt", g_modName)
+            Throw LANVOVEXError(objException, "GetTotalDDIssueOrPaymentAmt", g_modName)
         End Try
     End Function
 
@@ -373,7 +373,7 @@ Partial Public Class uDailyTransactions
             objUsrBr = Nothing
         Catch objException As Exception
 
-            Throw VSTLError(objException, "IsValidAutho1_2", g_modName)
+            Throw LANVOVEXError(objException, "IsValidAutho1_2", g_modName)
         End Try
     End Function
 
@@ -451,7 +451,7 @@ Partial Public Class uDailyTransactions
             mvarTransactionCode = 0
         Catch objException As Exception
 
-            Throw VSTLError(objException, "InitTrn", g_modName)
+            Throw LANVOVEXError(objException, "InitTrn", g_modName)
         End Try
     End Sub
     Public Function InsertRecordFromDaily(ByVal strQuery As String) As Boolean
@@ -466,7 +466,7 @@ Partial Public Class uDailyTransactions
             objDailyTrans = Nothing
         Catch objException As Exception
 
-            Throw VSTLError(objException, "InsertRecordFromDaily", g_modName)
+            Throw LANVOVEXError(objException, "InsertRecordFromDaily", g_modName)
         End Try
     End Function
     Public Function Transfer2MonthlyTable() As Boolean
@@ -484,7 +484,7 @@ Partial Public Class uDailyTransactions
             End If
         Catch objException As Exception
 
-            Throw VSTLError(objException, "Transfer2MonthlyTable", g_modName)
+            Throw LANVOVEXError(objException, "Transfer2MonthlyTable", g_modName)
         End Try
     End Function
 
@@ -540,7 +540,7 @@ Partial Public Class uDailyTransactions
 
         Catch objException As Exception
 
-            Throw VSTLError(objException, "IsValidLocker", g_modName)
+            Throw LANVOVEXError(objException, "IsValidLocker", g_modName)
         End Try
 
     End Function
@@ -564,7 +564,7 @@ Partial Public Class uDailyTransactions
             Return True
         Catch objException As Exception
 
-            Throw VSTLError(objException, "GetLockerTrnDetails", g_modName)
+            Throw LANVOVEXError(objException, "GetLockerTrnDetails", g_modName)
         End Try
 
     End Function

@@ -99,7 +99,7 @@ Partial Public Class uDailyTransactions
         Catch ex As Exception
             ' Errors from the row fill are wrapped with this method and module name before being
             ' rethrown.
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Sub
 
@@ -113,7 +113,7 @@ Partial Public Class uDailyTransactions
             FillProperties(rsMain.Rows(0))
 
         Catch ex As Exception
-            Throw VSTLError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
 
     End Sub

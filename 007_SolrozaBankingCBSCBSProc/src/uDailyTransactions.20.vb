@@ -116,7 +116,7 @@ Partial Public Class uDailyTransactions
 
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateLockerDetails", g_modName)
+            Throw LANVOVEXError(ex, "UpdateLockerDetails", g_modName)
         End Try
     End Function
 

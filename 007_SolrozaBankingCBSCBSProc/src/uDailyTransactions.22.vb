@@ -160,7 +160,7 @@ Partial Public Class uDailyTransactions
     ''' <summary>
     ''' Applies a reversal to the loan only when TrnType is LoanEITransfer and a trn_spl record
     ''' exists. Otherwise, and on success, it returns True. Errors are rethrown wrapped by
-    ''' VSTLError.
+    ''' LANVOVEXError.
     ''' </summary>
     Private Function UpdateLoanReversalTransactions() As Boolean
         Dim dblDuePrincipalAmount, dblRecPrincipalAmount As Decimal
@@ -375,7 +375,7 @@ Partial Public Class uDailyTransactions
             End If
 
         Catch ex As Exception
-            Throw basGen.VSTLError(ex, "UpdateLoanReversalTransactions", g_modName)
+            Throw basGen.LANVOVEXError(ex, "UpdateLoanReversalTransactions", g_modName)
         End Try
     End Function
 

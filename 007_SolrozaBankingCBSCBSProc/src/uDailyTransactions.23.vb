@@ -141,7 +141,7 @@ Partial Public Class uDailyTransactions
             End If
             MyTrnLoanObj = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateLoanTranasaction", g_modName)
+            Throw LANVOVEXError(ex, "UpdateLoanTranasaction", g_modName)
         End Try
 
     End Function

@@ -1,7 +1,7 @@
 #Region "Imports"
 Imports System.Data.SqlClient
 Imports System.Math
-Imports Solroza.Banking.CBS.BusinessCommon.Resources
+Imports Solroza.Banking.CBS.CBSProc.BusinessCommon.Resources
 Imports Solroza.Banking.CBS.Enums
 Imports Solroza.Banking.CBS.Enums.EnumClass
 #End Region
@@ -391,8 +391,8 @@ Partial Public Class uDailyTransactions
             obj.ReverseDisbAmountInSchd(dblAcNo, crRevAmt)
             Return Nothing
         Catch ex As Exception
-            ' Errors here are rethrown through VSTLError instead of being absorbed.
-            Throw VSTLError(ex, wClassName, g_modName)
+            ' Errors here are rethrown through LANVOVEXError instead of being absorbed.
+            Throw LANVOVEXError(ex, wClassName, g_modName)
         Finally
             obj = Nothing
         End Try
@@ -414,7 +414,7 @@ Partial Public Class uDailyTransactions
             If dt.Rows.Count = 0 Then Return Nothing
             Return dt
         Catch ex As Exception
-            Throw VSTLError(ex, wClassName, g_modName)
+            Throw LANVOVEXError(ex, wClassName, g_modName)
         End Try
     End Function
 

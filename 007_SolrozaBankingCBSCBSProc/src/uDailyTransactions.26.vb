@@ -426,7 +426,7 @@ Partial Public Class uDailyTransactions
             objDisbSchd = Nothing
         Catch ex As Exception
             ' Any failure is wrapped with this method and module name and rethrown to the caller.
-            Throw VSTLError(ex, "DeleteLoanTransaction", g_modName)
+            Throw LANVOVEXError(ex, "DeleteLoanTransaction", g_modName)
         End Try
         Return lRetVal
     End Function

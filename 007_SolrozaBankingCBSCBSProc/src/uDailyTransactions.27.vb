@@ -1,7 +1,7 @@
 Imports System.Configuration
 Imports System.Data.SqlClient
 Imports Solroza.Banking.CBS.CBSData
-Imports Solroza.Banking.CBS.CBSBusiness.basGen
+Imports Solroza.Banking.CBS.CBSProc.basGen
 Imports Solroza.Banking.CBS.CBSBusiness.basDayEnd
 Imports Solroza.Banking.CBS.Enums.EnumClass
 Partial Public Class uDailyTransactions
@@ -401,7 +401,7 @@ Partial Public Class uDailyTransactions
             End If
 
         Catch EX As Exception
-            Throw VSTLError(EX, "UpateTrnSplForOtherPay", g_modName)
+            Throw LANVOVEXError(EX, "UpateTrnSplForOtherPay", g_modName)
         Finally
             dbDelObj = Nothing
         End Try

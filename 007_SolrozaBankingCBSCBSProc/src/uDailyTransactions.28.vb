@@ -306,7 +306,7 @@ Partial Public Class uDailyTransactions
             ' are wrapped and rethrown.
             GetAutoNoListByTDBatchNumber = AutoRs.GetAutoNoListByTDBatchNumber(CDate(vTrnDate), lgBranchId, lgTDBatchNumber, tAuthoStat, OnlyDeletedRecords, blnExcludeInterestApp)
         Catch Err As Exception
-            Throw basGen.VSTLError(Err, "UpateTrnSplForOtherPay", g_modName)
+            Throw basGen.LANVOVEXError(Err, "UpateTrnSplForOtherPay", g_modName)
         Finally
             AutoRs = Nothing
         End Try
@@ -362,7 +362,7 @@ Partial Public Class uDailyTransactions
             Exit Function
 
         Catch Err As Exception
-            Throw basGen.VSTLError(Err, "MarkRelatedEntriesForDeleionForRD_TD", g_modName)
+            Throw basGen.LANVOVEXError(Err, "MarkRelatedEntriesForDeleionForRD_TD", g_modName)
         End Try
     End Function
     ''' <summary>

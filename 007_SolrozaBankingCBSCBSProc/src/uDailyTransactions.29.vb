@@ -192,7 +192,7 @@ Partial Public Class uDailyTransactions
         Catch ex As Exception
             ' UpdateLoanTrnFromAutho is not assigned on this path, so the function returns False
             ' after logging.
-            VSTLError(ex, "UpdateLoanTrnFromAutho", g_modName)
+            LANVOVEXError(ex, "UpdateLoanTrnFromAutho", g_modName)
         End Try
     End Function
 

@@ -95,7 +95,7 @@ Partial Public Class uDailyTransactions
             dr("CurrencyRate") = mvarCurrencyRate
             dr("CurrencyAmount") = mvarCurrencyAmount
         Catch ex As Exception
-            Throw VSTLError(ex, "FillRs", g_modName)
+            Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
 
     End Sub

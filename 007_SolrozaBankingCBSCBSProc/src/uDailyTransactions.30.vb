@@ -299,7 +299,7 @@ Partial Public Class uDailyTransactions
 
             ' Any failure, including an unparsable date in field 0, is rethrown wrapped with this
             ' method's name rather than returned as False.
-            Throw basGen.VSTLError(ex, "UpdateLoanRevTransactionsFromAutho", g_modName)
+            Throw basGen.LANVOVEXError(ex, "UpdateLoanRevTransactionsFromAutho", g_modName)
         End Try
 
 ExitPoint:

@@ -43,7 +43,7 @@ Partial Public Class uDailyTransactions
             For vCurPos = 0 To UBound(mArr) - 1
                 ' Each row needs at least six caret-separated fields:
                 ' ChargesType^Pattern^TaxCode^Charges^LedgerCode^PLAcNo. A shorter row raises an
-                ' index error, which is rethrown through VSTLError.
+                ' index error, which is rethrown through LANVOVEXError.
                 mArrInner = Split(mArr(vCurPos), "^")
 
                 With dbTaxApplyLog
@@ -77,7 +77,7 @@ Partial Public Class uDailyTransactions
             dbTaxApplyLog = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, ProcName, g_modName)
+            Throw LANVOVEXError(ex, ProcName, g_modName)
         End Try
     End Function
 #End Region
@@ -221,7 +221,7 @@ Partial Public Class uDailyTransactions
             ' returns, the instance fields hold the second leg's values.
             GenCrossCurrencyVouchers = blnOk
         Catch ex As Exception
-            Throw VSTLError(ex, ProcName, g_modName)
+            Throw LANVOVEXError(ex, ProcName, g_modName)
         End Try
     End Function
 
@@ -292,7 +292,7 @@ Partial Public Class uDailyTransactions
             ' True only when both nostros pass every check above.
             CheckNostroAcExists = True
         Catch ex As Exception
-            Throw VSTLError(ex, ProcName, g_modName)
+            Throw LANVOVEXError(ex, ProcName, g_modName)
         End Try
     End Function
 
@@ -327,7 +327,7 @@ Partial Public Class uDailyTransactions
 
             GetTellerGLAcno = True
         Catch ex As Exception
-            Throw VSTLError(ex, ProcName, g_modName)
+            Throw LANVOVEXError(ex, ProcName, g_modName)
         End Try
     End Function
 
@@ -378,7 +378,7 @@ Partial Public Class uDailyTransactions
 
             objAccounts = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, ProcName, g_modName)
+            Throw LANVOVEXError(ex, ProcName, g_modName)
         End Try
     End Function
 
@@ -403,7 +403,7 @@ Partial Public Class uDailyTransactions
             GetCashierTrnDetails = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, ProcName, g_modName)
+            Throw LANVOVEXError(ex, ProcName, g_modName)
         End Try
     End Function
 

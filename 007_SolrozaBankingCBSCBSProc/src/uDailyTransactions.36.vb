@@ -579,7 +579,7 @@ Partial Public Class uDailyTransactions
         Catch exp As Exception
             ' Any exception is wrapped with this procedure and module name and rethrown, so
             ' entries inserted before the failure are not undone here.
-            Throw VSTLError(exp, ProcName, g_modName)
+            Throw LANVOVEXError(exp, ProcName, g_modName)
         Finally
             olnkTrfHo = Nothing
         End Try

@@ -56,7 +56,7 @@ Partial Public Class uDailyTransactions
                 pOutOperatingBrCode = lintOperatingBrCode
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, FUN_NAME, g_modName)
+            Throw LANVOVEXError(ex, FUN_NAME, g_modName)
         Finally
             oGLPL = Nothing
         End Try
@@ -90,7 +90,7 @@ Partial Public Class uDailyTransactions
             End If
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, FUN_NAME, g_modName)
+            Throw LANVOVEXError(ex, FUN_NAME, g_modName)
         End Try
     End Function
 
@@ -109,10 +109,10 @@ Partial Public Class uDailyTransactions
         VbPointerTrn = New dPointerTransactions
         Try
             ' CInt throws OverflowException for values outside the Integer range. That
-            ' exception is rethrown through VSTLError like any other failure.
+            ' exception is rethrown through LANVOVEXError like any other failure.
             Return VbPointerTrn.DeleteTrans(CInt(pTransactionCode), CInt(pBrCode), CInt(pTDBatchNumber), pTrnDate)
         Catch ex As Exception
-            Throw VSTLError(ex, FUN_NAME, g_modName)
+            Throw LANVOVEXError(ex, FUN_NAME, g_modName)
         Finally
             VbPointerTrn = Nothing
         End Try
@@ -130,7 +130,7 @@ Partial Public Class uDailyTransactions
                 Exit Function
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, FUN_NAME, g_modName)
+            Throw LANVOVEXError(ex, FUN_NAME, g_modName)
         Finally
             lobjCurrency = Nothing
         End Try
@@ -151,7 +151,7 @@ Partial Public Class uDailyTransactions
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, FUN_NAME, g_modName)
+            Throw LANVOVEXError(ex, FUN_NAME, g_modName)
         Finally
             lobjInterestMaster = Nothing
             ldtInterestMaster = Nothing
@@ -212,14 +212,14 @@ Partial Public Class uDailyTransactions
             End With
 
             ' The insert's success is the method's result. Any exception is rethrown through
-            ' VSTLError, not returned as False.
+            ' LANVOVEXError, not returned as False.
             If lobjTDSMaster.InsertUpdateRecord(DataUpdateEnum.Insert) Then
                 Return True
             Else
                 Return False
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, FUN_NAME, g_modName)
+            Throw LANVOVEXError(ex, FUN_NAME, g_modName)
         End Try
     End Function
 

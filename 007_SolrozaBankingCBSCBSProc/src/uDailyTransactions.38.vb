@@ -1308,7 +1308,7 @@ CleanUp:
             mvarVoucherType = mvarVchType : VoucherType = mvarVoucherType : rsTran = Nothing
         Catch ex As Exception
             ' Any exception is rethrown wrapped with the method name.
-            Throw VSTLError(ex, "SaveDepositTransactionForOverDue", g_modName)
+            Throw LANVOVEXError(ex, "SaveDepositTransactionForOverDue", g_modName)
         Finally
             oAcc = Nothing
         End Try

@@ -201,7 +201,7 @@ Partial Public Class uDailyTransactions
 
             UpdateLoanAdvRecovery = True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateLoanAdvRecovery", g_modName)
+            Throw LANVOVEXError(ex, "UpdateLoanAdvRecovery", g_modName)
         Finally
             mTrnLnDetObj = Nothing
             mLnDetDc = Nothing
@@ -307,7 +307,7 @@ Partial Public Class uDailyTransactions
 
             UpdateLoanSubsidy = True
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateLoanSubsidy", g_modName)
+            Throw LANVOVEXError(ex, "UpdateLoanSubsidy", g_modName)
         Finally
             mTrnLnDetObj = Nothing
             mLoanSubsidyTrnObj = Nothing
@@ -533,7 +533,7 @@ Partial Public Class uDailyTransactions
             End With
             CreateLoanSubsidyAccount = A.AcNo
         Catch ex As Exception
-            Throw VSTLError(ex, fn, g_modName)
+            Throw LANVOVEXError(ex, fn, g_modName)
         End Try
     End Function
     ''' <summary>
@@ -579,7 +579,7 @@ Partial Public Class uDailyTransactions
                 End If
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, fn, g_modName)
+            Throw LANVOVEXError(ex, fn, g_modName)
         Finally
             mTrnAdvanceDetailsObj = Nothing
             obj = Nothing

@@ -957,9 +957,9 @@ Partial Public Class uDailyTransactions
             Exit Function
 
         Catch exp As Exception
-            ' Every exception, including error 1001, is rethrown wrapped by VSTLError with
+            ' Every exception, including error 1001, is rethrown wrapped by LANVOVEXError with
             ' this method's name.
-            Throw basGen.VSTLError(exp, "InsertUpdateRecord", g_modName)
+            Throw basGen.LANVOVEXError(exp, "InsertUpdateRecord", g_modName)
 
         End Try
 

@@ -63,7 +63,7 @@ Partial Public Class uDailyTransactions
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GenLoanAdvanceRecoveryCharges", g_modName)
+            Throw LANVOVEXError(ex, "GenLoanAdvanceRecoveryCharges", g_modName)
         Finally
             objChargesOb = Nothing
             objDT = Nothing
@@ -170,7 +170,7 @@ Partial Public Class uDailyTransactions
             Return True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GenLoanPreCloserCharges", g_modName)
+            Throw LANVOVEXError(ex, "GenLoanPreCloserCharges", g_modName)
         Finally
             objChargesOb = Nothing
             objDT = Nothing
@@ -199,7 +199,7 @@ Partial Public Class uDailyTransactions
                 Return .InsertUpdateRecord(EnumClass.DataUpdateEnum.InsertData)
             End With
         Catch ex As Exception
-            Throw VSTLError(ex, "ADDInFDReceiptPrintQueue", g_modName)
+            Throw LANVOVEXError(ex, "ADDInFDReceiptPrintQueue", g_modName)
         End Try
     End Function
 
@@ -217,7 +217,7 @@ Partial Public Class uDailyTransactions
                 objAdvDetails.Silent_Interest_Vouchers(mvarAmount, Me, mWorkingDate, mvarBranchCode, mTerminalId, mOperator, mvarCurrencyCode, False)
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateSilent_InterestVouchers", g_modName)
+            Throw LANVOVEXError(ex, "GenerateSilent_InterestVouchers", g_modName)
         Finally
             objAdvDetails = Nothing
         End Try
@@ -304,7 +304,7 @@ Partial Public Class uDailyTransactions
             End If
             Return True
         Catch ex As Exception
-            ' Errors are reported as False here rather than rethrown through VSTLError as in the
+            ' Errors are reported as False here rather than rethrown through LANVOVEXError as in the
             ' other methods, so callers must check the result.
             Return False
         Finally
@@ -329,7 +329,7 @@ Partial Public Class uDailyTransactions
             objActTyp = Nothing
 
         Catch ex As Exception
-            Throw VSTLError(ex, "IsPassbookPrintingAllow", g_modName)
+            Throw LANVOVEXError(ex, "IsPassbookPrintingAllow", g_modName)
         End Try
     End Function
 
@@ -503,7 +503,7 @@ Partial Public Class uDailyTransactions
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateCPCSTransactions", g_modName)
+            Throw LANVOVEXError(ex, "GenerateCPCSTransactions", g_modName)
         Finally
             objTrnCPCS = Nothing
             objCBills = Nothing

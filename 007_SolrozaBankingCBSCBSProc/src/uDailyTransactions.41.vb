@@ -163,7 +163,7 @@ Partial Public Class uDailyTransactions
         Catch ex As Exception
             ' Every failure is wrapped with the method and module name and rethrown. Callers get
             ' an exception rather than False for unexpected errors.
-            Throw VSTLError(ex, "GenerateDailyDepoPaymentCommVouchers", g_modName)
+            Throw LANVOVEXError(ex, "GenerateDailyDepoPaymentCommVouchers", g_modName)
         Finally
             DailyAgent = Nothing
             objDailyDepositControl = Nothing
@@ -254,7 +254,7 @@ Partial Public Class uDailyTransactions
             GenerateDailyDepoPaymentChargesVouchers = True
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateDailyDepoPaymentChargesVouchers", g_modName)
+            Throw LANVOVEXError(ex, "GenerateDailyDepoPaymentChargesVouchers", g_modName)
         Finally
             objDBAcc = Nothing
         End Try
@@ -287,7 +287,7 @@ Partial Public Class uDailyTransactions
 
 
         Catch ex As Exception
-            Throw VSTLError(ex, "ValidBankCode", g_modName)
+            Throw LANVOVEXError(ex, "ValidBankCode", g_modName)
         End Try
     End Function
 
@@ -384,7 +384,7 @@ Partial Public Class uDailyTransactions
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateVoucherForLoanServiceCharge", g_modName)
+            Throw LANVOVEXError(ex, "GenerateVoucherForLoanServiceCharge", g_modName)
         Finally
             objDailyTrans = Nothing
             objLoanDetails = Nothing
@@ -462,7 +462,7 @@ Partial Public Class uDailyTransactions
             objDaily.mvarCurrencyAmount = mvarCurrencyAmount
 
         Catch ex As Exception
-            Throw VSTLError(ex, "SetCurrentvaluestoDailyForLocker", g_modName)
+            Throw LANVOVEXError(ex, "SetCurrentvaluestoDailyForLocker", g_modName)
         End Try
     End Sub
     ''' <summary>
@@ -553,7 +553,7 @@ Partial Public Class uDailyTransactions
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateLockerPenalVoucher", g_modName)
+            Throw LANVOVEXError(ex, "GenerateLockerPenalVoucher", g_modName)
         Finally
             If Not objDbAcc Is Nothing Then
                 objDbAcc.Dispose()
@@ -614,7 +614,7 @@ Partial Public Class uDailyTransactions
             End With
 
         Catch ex As Exception
-            Throw VSTLError(ex, "GenerateUtilityPLVoucher", g_modName)
+            Throw LANVOVEXError(ex, "GenerateUtilityPLVoucher", g_modName)
         Finally
             If Not objDbAcc Is Nothing Then
                 objDbAcc.Dispose()

@@ -63,7 +63,7 @@ IsValidErr:
 			End If
 			Exit Function
 		Catch excep As Exception
-			Throw VSTLError(excep, "IsValid", g_modName)
+			Throw LANVOVEXError(excep, "IsValid", g_modName)
 		End Try
 	End Function
 
@@ -85,7 +85,7 @@ IsValidErr:
 			End If
 			IsValidFunction = IsValidFunction
 		Catch excep As Exception
-			Throw VSTLError(excep, "IsValidFunction", g_modName)
+			Throw LANVOVEXError(excep, "IsValidFunction", g_modName)
 		End Try
 	End Function
 
@@ -191,7 +191,7 @@ IsValidErr:
 			objBankParameters = Nothing
 			Exit Function
 		Catch excep As Exception
-			Throw VSTLError(excep, "IsValidGeneral", g_modName)
+			Throw LANVOVEXError(excep, "IsValidGeneral", g_modName)
 		End Try
 	End Function
 

@@ -265,7 +265,7 @@ Partial Public Class uDailyTransactions
                             End If
                             If Not (IsDBNull(.OpeningDate)) Then
                                 ' AllowedPeriod is a Short, so a gap above 32767 days overflows
-                                ' and the error is rethrown through VSTLError. Example: opened 1
+                                ' and the error is rethrown through LANVOVEXError. Example: opened 1
                                 ' March, posting 11 March gives 10, which raises the warning when
                                 ' NewAccountPeriod is 30.
                                 AllowedPeriod = DateDiff(Microsoft.VisualBasic.DateInterval.Day, CDate(.OpeningDate), CDate(mvarTrnDate))
@@ -383,7 +383,7 @@ Partial Public Class uDailyTransactions
             IsValidAccount = isValid
             ModuleTypeEnum = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidAccount", g_modName)
+            Throw LANVOVEXError(ex, "IsValidAccount", g_modName)
         End Try
     End Function
 
@@ -439,7 +439,7 @@ Partial Public Class uDailyTransactions
             End If
             IsValidForOffLine = True
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidForOffLine", g_modName)
+            Throw LANVOVEXError(ex, "IsValidForOffLine", g_modName)
         End Try
     End Function
 
@@ -486,7 +486,7 @@ Partial Public Class uDailyTransactions
             Exit Function
 
         Catch ex As Exception
-            Throw (VSTLError(ex, "IsBranchOffLine", g_modName))
+            Throw (LANVOVEXError(ex, "IsBranchOffLine", g_modName))
         End Try
     End Function
 
@@ -511,7 +511,7 @@ Partial Public Class uDailyTransactions
                 IsAccountBranchOffLine = True
             End If
         Catch ex As Exception
-            Throw VSTLError(ex, "IsAccountBranchOffLine", g_modName)
+            Throw LANVOVEXError(ex, "IsAccountBranchOffLine", g_modName)
         End Try
     End Function
 End Class

@@ -143,7 +143,7 @@ Partial Public Class uDailyTransactions
             End If
             IsValidDebitsCash = IsValidMain
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidDebitsCash", g_modName)
+            Throw LANVOVEXError(ex, "IsValidDebitsCash", g_modName)
         End Try
     End Function
 
@@ -198,7 +198,7 @@ Partial Public Class uDailyTransactions
             End Select
             IsValidDebitsTransfer = IsValidMain
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidDebitsTransfer", g_modName)
+            Throw LANVOVEXError(ex, "IsValidDebitsTransfer", g_modName)
         End Try
     End Function
 
@@ -230,7 +230,7 @@ Partial Public Class uDailyTransactions
                     Exit Function
                 Else
                     ' CShort throws an overflow if the bank code is above 32767. The catch block
-                    ' then re-raises it through VSTLError.
+                    ' then re-raises it through LANVOVEXError.
                     If Not ValidBankCode(BranchCode, CShort(ClearingDetails.BankCode)) Then
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0109") & "|"
                         IsValidMain = False
@@ -259,7 +259,7 @@ Partial Public Class uDailyTransactions
             End Select
             IsValidDebitsClearing = IsValidMain
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidDebitsClearing", g_modName)
+            Throw LANVOVEXError(ex, "IsValidDebitsClearing", g_modName)
         End Try
 
 
@@ -288,7 +288,7 @@ Partial Public Class uDailyTransactions
             End If
             Return True
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidChequeDate", g_modName)
+            Throw LANVOVEXError(ex, "IsValidChequeDate", g_modName)
         End Try
     End Function
     ''' <summary>
@@ -512,7 +512,7 @@ Exit_IsValidChequeNumber:
 
             IsValidCredits = IsValidMain
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidCredits", g_modName)
+            Throw LANVOVEXError(ex, "IsValidCredits", g_modName)
         End Try
 
 End Function
@@ -533,7 +533,7 @@ End Function
             End With
             IsValidForGovt = True
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidForGovt", g_modName)
+            Throw LANVOVEXError(ex, "IsValidForGovt", g_modName)
         End Try
 
     End Function

@@ -35,7 +35,7 @@ Partial Public Class uDailyTransactions
             End With
             IsValidForUtility = True
         Catch ex As Exception
-            Throw VSTLError(ex, "IsValidForUtility", g_modName)
+            Throw LANVOVEXError(ex, "IsValidForUtility", g_modName)
         End Try
     End Function
     Private Function IsValidPayOrderPayment() As Boolean
@@ -252,7 +252,7 @@ Partial Public Class uDailyTransactions
             End If
 
         Catch ex As Exception
-            Throw VSTLError(ex, "CheckAndGenerateTODEntry", g_modName)
+            Throw LANVOVEXError(ex, "CheckAndGenerateTODEntry", g_modName)
         End Try
     End Function
     Private Sub UpdateDebitCash(ByRef UpdateMode As DataUpdateEnum)
@@ -300,7 +300,7 @@ Partial Public Class uDailyTransactions
 
             objTok = Nothing
         Catch ex As Exception
-            Throw VSTLError(ex, "UpdateDebitCash", g_modName)
+            Throw LANVOVEXError(ex, "UpdateDebitCash", g_modName)
         Finally
             objBankParam = Nothing
         End Try

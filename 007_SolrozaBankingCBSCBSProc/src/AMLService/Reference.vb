@@ -54,7 +54,7 @@ Namespace AMLService
             MyBase.New
             ' This assignment goes through the shadowed Url setter. At this point the base address
             ' is still empty, so the setter never resets credentials here.
-            Me.Url = Global.Solroza.Banking.CBS.CBSProc.My.MySettings.Default.iCBSBusiness_AMLService_Service
+            Me.Url = Global.Solroza.Banking.CBS.CBSProc.Settings.Default.iCBSBusiness_AMLService_Service
             If (Me.IsLocalFileSystemWebService(Me.Url) = true) Then
                 ' This goes through the shadowed setter, which sets the explicit flag to True. The
                 ' next line must therefore follow it to put the flag back.

@@ -25,7 +25,7 @@ Namespace alertws
             MyBase.New
             ' Every new instance starts at the URL in application settings. Changing that setting
             ' redirects all clients created afterwards.
-            Me.Url = Global.Solroza.Banking.CBS.CBSProc.My.MySettings.Default.iCBSBusiness_alertws_Alerts
+            Me.Url = Global.Solroza.Banking.CBS.CBSProc.Settings.Default.iCBSBusiness_alertws_Alerts
             If (Me.IsLocalFileSystemWebService(Me.Url) = true) Then
                 Me.UseDefaultCredentials = true
                 ' False marks the credentials as set by the constructor, not the caller, so the
