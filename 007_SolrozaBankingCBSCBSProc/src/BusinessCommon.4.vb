@@ -6,8 +6,7 @@ Imports System.Web.HttpContext
 
 #Region " Start of BusinessCommon "
 Partial Public Class BusinessCommon
-    Inherits Solroza.Banking.CBS.DBInterface.AdoCmd
-    Implements White.Menus.DBDataControl.IDbDataRecordSelection
+    Inherits Solroza.Banking.CBS.CBSData.DataCommon
 
 #Region "GenerateLoanChgRecPayVoucher"
     Public Function GenerateLoanChgRecPayVoucher(ByVal pobjDaily As Object, ByVal intDailyAuto As Integer, _
