@@ -7,7 +7,7 @@ Imports Solroza.Banking.CBS.Functions
 Imports Solroza.Banking.CBS.Data
 
 Partial Public Class bDailyTransactions
-    Inherits Solroza.Banking.CBS.Common.BusinessCommon
+    Inherits Solroza.Banking.CBS.CBSProc.BusinessCommon
     'Data structure for class bDailyTransactions
 
     'Data structure for collection rsMain

@@ -19,7 +19,7 @@ End Class
 'This File Keeps the Record of ECS Account Transactions 
 '**************************************************************************************************************************
 Public Class bECSClientMaster
-    Inherits Solroza.Banking.CBS.Interfaces.BusinessCommon
+    Inherits Solroza.Banking.CBS.CBSProc.BusinessCommon
     Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bECSClientMaster"
 
     Private mvarAuto As Int32

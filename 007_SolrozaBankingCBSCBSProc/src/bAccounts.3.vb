@@ -5,7 +5,7 @@ Imports System.Math
 Imports Solroza.Banking.CBS.CBSData
 Imports Solroza.Banking.CBS.CBSEnums
 Imports Solroza.Banking.CBS.Enums
-Imports Solroza.Banking.CBS.CBSBusiness.BusinessCommon
+Imports Solroza.Banking.CBS.CBSProc.BusinessCommon
 Imports Solroza.Banking.CBS.CBSBusiness.BusinessEnum
 
 #End Region

@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 
 Imports Solroza.Banking.CBS.Enums.EnumClass
-Imports Solroza.Banking.CBS.Core.BusinessCommon
+Imports Solroza.Banking.CBS.CBSProc.BusinessCommon
 Imports Solroza.Banking.CBS.CBSData
 
 ''' <summary>

@@ -5,7 +5,7 @@ Imports Solroza.Banking.CBS.CBSData
 Imports System.Web
 
 Partial Public Class bChangeHistory
-    Inherits CBSProc.BusinessCommon
+    Inherits Solroza.Banking.CBS.CBSProc.BusinessCommon
     Implements IDisposable
     ''' <summary>
     ''' Holds the last record loaded by GetRecord or built by InsertUpdateRecord. FillProperties and

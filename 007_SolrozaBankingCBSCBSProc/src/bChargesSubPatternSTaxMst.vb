@@ -5,7 +5,7 @@ Imports Solroza.Banking.CBS.CBSData
 Imports Solroza.Banking.CBS.Enums
 Imports Solroza.Banking.CBS.Enums.EnumClass
 Imports Solroza.Banking.CBS.DBCommon
-Imports Solroza.Banking.CBS.BusinessCommon
+Imports Solroza.Banking.CBS.CBSProc.BusinessCommon
 
 
 ''' <summary>

@@ -6,7 +6,7 @@ Imports Solroza.Banking.CBS.Enums
 Imports Solroza.Banking.CBS.Enums.EnumClass
 Imports Solroza.Banking.CBS.Enums.EnumCharges
 Imports Solroza.Banking.CBS.DBCommon
-Imports Solroza.Banking.CBS.BusinessCommon
+Imports Solroza.Banking.CBS.CBSProc.BusinessCommon
 
 ''' <summary>
 ''' Business object for one charge waiver row of an account. It loads by AutoID or by account,

@@ -1,6 +1,6 @@
 Imports Solroza.Banking.CBS.Enums.EnumClass
 Partial Public Class bCustomerDefaults
-    Inherits CBSProc.BusinessCommon
+    Inherits Solroza.Banking.CBS.CBSProc.BusinessCommon
 
     ''' <summary>
     ''' Every method passes this to LANVOVEXError so wrapped errors name this class; keep it in step

@@ -10,7 +10,7 @@ Imports Solroza.Banking.CBS.CBSData
 ''' ever read or written, so each instance stands for a single log entry.
 ''' </summary>
 Public Class bDDAsciiImpLog
-    Inherits Solroza.Banking.CBS.BusinessCommon
+    Inherits Solroza.Banking.CBS.CBSProc.BusinessCommon
 
 
     Private Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bDDAsciiImpLog"

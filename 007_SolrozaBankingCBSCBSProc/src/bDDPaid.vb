@@ -11,7 +11,7 @@ Imports Solroza.Banking.CBS.CBSData
 ''' from the first row returned.
 ''' </summary>
 Public Class bDDPaid
-    Inherits Solroza.Banking.CBS.BusinessCommon
+    Inherits Solroza.Banking.CBS.CBSProc.BusinessCommon
 
     Private Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bDDPaid"
     'Public properties

@@ -1,5 +1,5 @@
 Imports System.Data.SqlClient
-Imports Solroza.Banking.CBS.BusinessCommon
+Imports Solroza.Banking.CBS.CBSProc.BusinessCommon
 Imports Solroza.Banking.CBS.CBSData
 Imports Solroza.Banking.CBS.Enums
 

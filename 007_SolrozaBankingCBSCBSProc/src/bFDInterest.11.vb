@@ -1,12 +1,12 @@
 Imports VB = Microsoft.VisualBasic
-Imports iCBSBusiness.bBankParameters
+Imports Solroza.Banking.CBS.CBSProc.bBankParameters
 Imports Solroza.Banking.CBS.Enums.EnumClass
 Imports Solroza.Banking.CBS.CBSData
 Imports System.Data.SqlClient
 Imports Functions.UserRights
-Imports iCBSBusiness.bAccountMaster
+Imports Solroza.Banking.CBS.CBSProc.bAccountMaster
 Imports iCBSBusiness.bCommon
-Imports iCBSBusiness.bDailyTransactions
+Imports Solroza.Banking.CBS.CBSProc.bDailyTransactions
 Imports iCBSBusiness.bCustomerMaster
 Imports iCBSBusiness.bLoanMaster
 Partial Public Class bFDInterest

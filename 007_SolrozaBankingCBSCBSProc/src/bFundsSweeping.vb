@@ -10,7 +10,7 @@ Imports System.Data.SqlClient
 ''' date.
 ''' </summary>
 Public Class bFundsSweeping
-    Inherits Global.Solroza.Banking.CBS.CBSBusiness.BusinessCommon
+    Inherits Global.Solroza.Banking.CBS.CBSProc.BusinessCommon
 
     Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bFundsSweeping"
 

@@ -6,7 +6,7 @@ Imports Solroza.Banking.CBS.CBSData
 Imports System.Data.SqlClient
 
 Partial Public Class bibc
-    Inherits CBSProc.BusinessCommon
+    Inherits Solroza.Banking.CBS.CBSProc.BusinessCommon
 
     Private Function fPostAcEntriesForChqByClr(ByRef pWorkingDate As Object) As Boolean
         Dim objTransactions As bClearingTransactions

@@ -10,7 +10,7 @@ Imports Solroza.Banking.CBS.Enums.SystemEnumClass
 ''' </summary>
 Public Class bLockerParameter
 
-    Inherits CBSProc.BusinessCommon
+    Inherits Solroza.Banking.CBS.CBSProc.BusinessCommon
     ''' <summary>
     ''' Module name passed to LANVOVEXError in every handler.
     ''' </summary>

@@ -3,7 +3,7 @@ Option Explicit On
 Imports System.Data.SqlClient
 Imports Solroza.Banking.CBS.Enums.EnumClass
 Imports iCBSBusiness.businessHelper
-Imports iCBSBusiness.BusinessCommon
+Imports Solroza.Banking.CBS.CBSProc.BusinessCommon
 
 ''' <summary>
 ''' Holds one operation mode record. The table from the last GetRecord stays in rsMain, and

@@ -3,7 +3,7 @@ Option Explicit On
 Imports System.Data.SqlClient
 Imports Solroza.Banking.CBS.Enums.EnumClass
 Imports iCBSBusiness.businessHelper
-Imports iCBSBusiness.BusinessCommon
+Imports Solroza.Banking.CBS.CBSProc.BusinessCommon
 
 ''' <summary>
 ''' Holds one menu option with its rights and its branch and offline flags. rsMain keeps the table

@@ -6,7 +6,7 @@ Option Explicit On
 ''' InsertUpdateRecord writes them back.
 ''' </summary>
 Public Class bProductStatus
-	Inherits CBSProc.BusinessCommon
+	Inherits Solroza.Banking.CBS.CBSProc.BusinessCommon
 	
 	Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bProductStatus"
 	'default property values

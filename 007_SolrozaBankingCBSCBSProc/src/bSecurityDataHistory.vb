@@ -12,7 +12,7 @@ Imports System.Data.SqlClient
 ''' properties mirror the columns of the table held in rsMain.
 ''' </summary>
 Public Class bSecurityDataHistory
-    Inherits CBSProc.BusinessCommon
+    Inherits Solroza.Banking.CBS.CBSProc.BusinessCommon
 
     Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bSecurityDataHistory"
 #Region "      Properties"

@@ -6,7 +6,7 @@ Imports Solroza.Banking.CBS.CBSData
 ''' rsMain holds the loaded table, and only its row 0 is read or written.
 ''' </summary>
 Public Class bShareScriptMaster
-    Inherits CBSProc.BusinessCommon
+    Inherits Solroza.Banking.CBS.CBSProc.BusinessCommon
     Implements IDisposable
     Private disposed As Boolean = False
 

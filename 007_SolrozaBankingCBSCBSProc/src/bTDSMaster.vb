@@ -9,7 +9,7 @@ Imports Solroza.Banking.CBS.Enums.EnumClass
 ''' to the government.
 ''' </summary>
 Public Class bTDSMaster
-    Inherits CBSProc.BusinessCommon
+    Inherits Solroza.Banking.CBS.CBSProc.BusinessCommon
     Private Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bTDSMaster"
 
     Private mvarAuto As Integer

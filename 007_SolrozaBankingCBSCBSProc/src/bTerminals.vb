@@ -3,9 +3,9 @@ Option Explicit On
 Imports Solroza.Banking.CBS.CBSData
 Imports Solroza.Banking.CBS.Enums.EnumClass
 Imports System.Transactions
-Imports Solroza.Banking.CBS.BusinessCommon.CM
-Imports Solroza.Banking.CBS.BusinessCommon.CommonDB
-Imports Solroza.Banking.CBS.BusinessCommon.CBSBusinessFn
+Imports Solroza.Banking.CBS.CBSProc.BusinessCommon.CM
+Imports Solroza.Banking.CBS.CBSProc.BusinessCommon.CommonDB
+Imports Solroza.Banking.CBS.CBSProc.BusinessCommon.CBSBusinessFn
 Imports System.Web
 
 ''' <summary>

@@ -1,6 +1,6 @@
 Imports System.Data.SqlClient
 Imports Solroza.Banking.CBS.Enums.EnumClass
-Imports Solroza.Banking.CBS.CBSProc.basGeneral.basGen
+Imports Solroza.Banking.CBS.CBSProc.basGen
 Imports Solroza.Banking.CBS.CBSData
 
 Partial Public Class bTrnUtility

@@ -4,7 +4,7 @@ Imports Solroza.Banking.CBS.CBSData
 Imports System.Text
 
 Partial Public Class uDailyTransactions
-    Inherits Solroza.Banking.CBS.BussBase.BusinessCommon
+    Inherits Solroza.Banking.CBS.CBSProc.BusinessCommon
 
 #Region "Properties"
 

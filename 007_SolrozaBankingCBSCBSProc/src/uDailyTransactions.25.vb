@@ -1,7 +1,7 @@
 #Region "Imports"
 Imports System.Data.SqlClient
 Imports System.Math
-Imports Solroza.Banking.CBS.BusinessCommon.Resources
+Imports Solroza.Banking.CBS.CBSProc.BusinessCommon.Resources
 Imports Solroza.Banking.CBS.Enums
 Imports Solroza.Banking.CBS.Enums.EnumClass
 #End Region

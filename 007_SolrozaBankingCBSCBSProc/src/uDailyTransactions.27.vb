@@ -1,7 +1,7 @@
 Imports System.Configuration
 Imports System.Data.SqlClient
 Imports Solroza.Banking.CBS.CBSData
-Imports Solroza.Banking.CBS.CBSBusiness.basGen
+Imports Solroza.Banking.CBS.CBSProc.basGen
 Imports Solroza.Banking.CBS.CBSBusiness.basDayEnd
 Imports Solroza.Banking.CBS.Enums.EnumClass
 Partial Public Class uDailyTransactions
