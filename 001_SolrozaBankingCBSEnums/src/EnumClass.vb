@@ -5,28 +5,9 @@ Public Class EnumClass
     End Enum
 
     Public Enum AcAddEditEnum
-        ADD
-        Edit
-        AcEdit
-        AcAddEditModeEdit
-        bAdd
-        bEdit
-        Add_Renamed
+        Add
         Modify
-        Modification
-        Creation
-        AddMode
-        EditMode
-        ADD_Button_1
-        AcEditMode
         AuthorisationMode
-        msqEdit
-        ModifyRecord
-        csAdd
-        csEdit
-        conAdd
-        conEdit
-        AcAdd
     End Enum
 
     Public Enum AcBaseType
@@ -202,6 +183,7 @@ Public Class EnumClass
     End Enum
 
     Public Enum AccountStatus
+        Closed
         Dormant
         InOperative
         Operative
@@ -210,7 +192,6 @@ Public Class EnumClass
         Recalled
         WithdrawalsStopped
         OperationsStopped
-        Closed
         Frozen
         Close
     End Enum
@@ -279,6 +260,7 @@ Public Class EnumClass
         OperationsStopped
         SuitFile
         Decree
+        NPA
     End Enum
 
     Public Enum AccountTypeEnum
@@ -356,6 +338,9 @@ Public Class EnumClass
         RetOutwardCheque
         RetInwardCheque
         EmailAcctAct
+        Welcome_Message
+        ATM_Welcome_Message
+        Email_Alert_Activation
         LicenceExpireReminder
         LimitAmountModified
         InsuranceRenewal
@@ -773,10 +758,6 @@ Public Class EnumClass
         LoanOnCompoundInterest
     End Enum
 
-    Public Enum BankingNatureEnum
-        Rural_Bank
-    End Enum
-
     Public Enum BankingNatureType
         Zonal
         IndxDep
@@ -785,6 +766,10 @@ Public Class EnumClass
 
     Public Enum BankNature
         MicroFinance
+        Hospitals
+        HOUSING_FINANCE_COMPANY
+        RD_MUTUAL_BENEFIT_FUND
+        MELRETEC_STATE_COOPERATIVE_BANK_LTD
         CooperativeBank
         PCPBL
         RRBL
@@ -799,6 +784,8 @@ Public Class EnumClass
         LORRETOR_Bank
         LORVIRA_Bank
         AXIS_Bank
+        PublicSectorBank
+        AndhraUttarPrdeshRURALBANK
         Corporative
         Federation
         CreditSociety
@@ -822,6 +809,7 @@ Public Class EnumClass
         Urban
         Cooperative
         NBFC
+        Finacle
         GSCO
         GSCMFACT
         MEGHALAYA
@@ -838,8 +826,10 @@ Public Class EnumClass
         ModelDevelopmentBank
         ImpericialBank
         IIBF
+        ProMutual
         VCBank
         Cooperative_Bank
+        Society
         InternetBanking
         CoopBank
         MICRO_FINANCE_PLUS
@@ -912,6 +902,9 @@ Public Class EnumClass
         Specialised
         PrimaryUrbanInstitution
         PrimaryAgric_Dev_Bank
+        Treasury
+        NDCC
+        DevelopmentBank
         Bank
         NBFC
         DDCC
@@ -956,6 +949,7 @@ Public Class EnumClass
         VALRELIO
         FENSANOR
         ZENBEFEN
+        CoopBank
         BangladeshBank
         InvestorServicesTORRELIA
         GALTETRA
@@ -975,7 +969,6 @@ Public Class EnumClass
         ruralbankmp
         MELRETEC
         PACs
-        CoopBank
         NonCoopBank
         Saving_Bank
         Overdraft
@@ -1000,6 +993,11 @@ Public Class EnumClass
         CooperativeMillsSamiti
         SahakariBank
         IndividualBank
+        Investment
+        Bank_Union_Cooporative
+        Bank_Commercial
+        BankGroup
+        Bank_Union_Cooperative_Multiplic
         StateCooperative
         ObvoVia
         ELRABEX
@@ -1027,6 +1025,7 @@ Public Class EnumClass
         U_C_B
         RisingTide
         Corporation
+        Rural_Bank
         Federal
         Raldeza_Bank
         DistrictCentralCooperativeBank
@@ -1046,6 +1045,7 @@ Public Class EnumClass
         PL
         Handicrafts
         Customer_Web_Bank
+        FinanceCorporation
         DenaBank
         IDBI
         Islamic
@@ -1068,8 +1068,12 @@ Public Class EnumClass
         Generic
         CoopSociety
         SBI
+        MultiCurrency
+        FINO
+        Petroleum
         FENMELIO
         [Private]
+        RBI_CBS
     End Enum
 
     Public Enum BankNatureLDB
@@ -1129,11 +1133,13 @@ Public Class EnumClass
     Public Enum BaseType
         Loan
         GL
+        Loans
+        Passbook
+        ODSecured
         Deposit
         Bank
         Employee
         Split
-        Loans
         Assets
     End Enum
 
@@ -1152,12 +1158,17 @@ Public Class EnumClass
         CashCredit
         GL_ACCONUT_TYPE
         PL_ACCOUNT_TYPE
+        btReceivableAsset
+        btLoans
+        btDeposits
+        btCashCredit
         Gold
         SundryCreditors
         GL
         BankAccounts
         Suspense
         Expense
+        Asset
         TermLoanAc
         LineOfCredit
         CCAC
@@ -1172,11 +1183,19 @@ Public Class EnumClass
         CashInTransit
         All_Transaction
         BaseGroup
+        RemittancePayable
+        MiscellaneousRemittanceAdj
+        NostroBase
+        MiscellaneousDepositTD
         SBCA
+        btGL
         KhataBook
         DailyDeposit
         LoanAccount
         FixedDeposit
+        Subsidiary
+        General
+        BankCustomer
         eODAccount
         eCurrentAccount
         LoansType
@@ -1218,6 +1237,9 @@ Public Class EnumClass
         SSI_ACCOUNT
         NRIs
         StaffSBAc
+        cusAccountLoan
+        CusAccountMargin
+        cusAccountRegular
         BaseGL
         BaseSB
         BaseCA
@@ -1234,7 +1256,6 @@ Public Class EnumClass
         CurrentAccount
         CurrentLoanAccounting
         FD
-        General
         Advance
         Locker
         Recurring
@@ -1243,27 +1264,6 @@ Public Class EnumClass
         TrustCC
         CorporateHouseCC
         HighNetworthIndCC
-    End Enum
-
-    Public Enum BaseTypeEnums
-        btReceivableAsset
-        btLoans
-        btDeposits
-        btCashCredit
-    End Enum
-
-    Public Enum BaseTypesEnum
-        Asset
-        NostroBase
-        Deposit
-        Loan
-        GL
-        Subsidiary
-        General
-        BankCustomer
-        cusAccountLoan
-        CusAccountMargin
-        cusAccountRegular
     End Enum
 
     Public Enum BCPOStatusEnum
@@ -1562,6 +1562,36 @@ Public Class EnumClass
     End Enum
 
     Public Enum ChargesPatternIdEnum
+        OCC_AOLD
+        OBC_AOLD
+        DD_AOLD
+        CBwithdraw
+        ICOLD_SelfBranch
+        SI_DVD
+        DAG
+        DormancyCharge
+        MTTTC
+        OCC_AORR
+        OBC_AORR
+        ICRR_SelfBranch
+        SI_DD
+        SI_PCD
+        DD_AORR
+        OCCR
+        OBCR
+        IBDD
+        IRR
+        MTTTCO
+        IR
+        OCCR_SBank
+        OCC_PO_DD
+        OBCR_PO
+        SlabPenal
+        AccountClosing
+        ColorCharge
+        OCC_Other
+        OBC_Other
+        RDP_SI_RINT
         IntrstPymntCmsn
         DDcommission
         StandingInstDDComm
@@ -1987,13 +2017,10 @@ Public Class EnumClass
     End Enum
 
     Public Enum CrDrEnum
-        Cr_
-        Debit
         Credit
+        Debit
         ClearingDebit
         Cheque
-        vDebit
-        vCredit
     End Enum
 
     Public Enum CRDRIndicatorEnum
@@ -2021,11 +2048,6 @@ Public Class EnumClass
         Contra
     End Enum
 
-    Public Enum CreditDebitType
-        Debit
-        Credit
-    End Enum
-
     Public Enum CreditStatusEnum
         Pending
     End Enum
@@ -2040,10 +2062,6 @@ Public Class EnumClass
 
     Public Enum CummNonCumm
         NonCummulative
-    End Enum
-
-    Public Enum CurrCodePosEnum
-        Before
     End Enum
 
     Public Enum CurrencyEnum
@@ -2096,83 +2114,14 @@ Public Class EnumClass
     End Enum
 
     Public Enum DataBaseTypeEnum
-        Oracle
-        SQL
-        fSQL
-        SQLServer
-        MSSQL
-        OracleDB
-        SqlDB
-        SqlDataBase
-        OracleDataBase
-        DBTYPEMSSQL
-        DBTypeOracle
-        Database_Oracle
-        SQLServerDataBase
-        Access
-        Oralce
-        MYSQL
-        OraClient
-        MsAccess
-        OLEDB
-        OracleClient
-        SQLClient
-        MSAcess2000
-        dbOracle
-        Ole
-        OraDB
-        POSTGRESQL
-        VB6SqlServer
-        clsORACLEDB
-        ORA
-        Oracle8i
-        DATABASE_TYPE_SQLSERVER
-        DATABASE_TYPE_ORACLE
-        ODBC
-        DB2
-        Type_Oracle
-        OracleNative
-        SQL_Server
-        ORCL
-        Sybase
-        SQLServer2005
-        MSSq
-        Microsoft_SQL_Server
-        Oracle_Server
-        CBSSqlClient
-        CBSODP
-        dbtSQLServer
-        dbtOracle
-        DBMSOracle
-        SqlDBTypeServer
-        OracleDBType
-        SQLOLEDB
-        dbMSSQL
-        OracleOLE
-        MicrosoftSQL
-        MS_SQL_Server
-        msOracle
-        eDBOracle
-        SQLNCLI
-        DataBaseTypeOracleClient
-        OraOleDB
-        Oracle10G
-        MSSQLServer
-        DBOra
-        DBSQL
-        xml
-        Logic_Oracle8i
-        DataBaseTypeOracle
-        SQL_SERVER_DB
-        ORACLE_DB
-        SQLServerDB
-        ORACLE_
-        ITZOracle
-        Oracle9i
-        SQLZero
-        SQLBase
-        OleDbAccess
-        dbSQLServer
+        SQLSERVER = 1
+        ORACLE = 2
+        MYSQL = 3
+        DB2 = 4
+        MSACCESS = 5
+        ODBC = 6
+        OLEDB = 7
+        SQLServer2005 = 8
     End Enum
 
     Public Enum DataIndicatorEnum
@@ -2192,332 +2141,32 @@ Public Class EnumClass
 
     Public Enum DataUpdateEnum
         Insert
-        AddNew
         Update
-        EditRecord
-        NewRecord
-        Add_Record
-        Modify
-        Add
-        SaveNew
-        InsertMode
-        Edit
-        Create
-        AddMode
-        enuInsertData
-        Insert_Record
-        NewDataMode
-        NewEntry
-        UpdateDataMode
-        action_insert
-        updNewRecordMode
-        InsertData
-        dbLMAdd
-        dbLMUpdate
-        UpdateData
-        bAdd
-        bEdit
-        InsertRec
-        UpdateRec
-        InsertOnly
-        enuInsertMode
-        enuUpdateMode
-        InsertAll
-        DataEntry_Add
-        Create_record
-        ModifyRecord
-        AddNewMode
-        EditMode
-        INSERT_DATA_MODE
-        edInsert
-        edEdit
-        OverWrite
-        iUpdate
-        DataNew
-        DataEdit
-        enuInsert
-        UpdateAll
-        RefreshData
-        AllData_Update
-        AllData_Insert
-        adModeAddNew
-        Insert_Data
-        Update_Data
-        dAddMode
-        InsertRecord
-        InsertNew
-        UpdateCurrent
-        GetStructureForInsert
-        AddNewRecord
-        AddNewData
-        ModifyMode
-        UpdateRecord
         InsertUpdate
-        dAdd
-        UpdateMode
-        DataAddMode
-        cDataUpdate
-        cDataInsert
-        NewData
-        Add_Mode
-        Update_Mode
-        PartialUpdate
-        chInsert
-        chUpdate
-        enmAdd
-        StartNewRecord
-        duForDailyVoucher
-        iAdd
-        Adding
-        AddFlag
-        ModifyFlag
-        enuUpdate
-        dbAddNew
-        dbEdit
-        Append
-        enumInsert
-        Add_Renamed
-        Update_Renamed
-        NEW_RECORD
-        ModifyData
-        UpdateDetails
-        DataMode_Insert
-        DataUpdateAdd
-        DataUpdateEdit
-        dEdit
-        diInsertMode
-        EditDataMode
-        enuDAInsert
-        enuDAUpdate
-        gUpdate
-        gInsert
-        VoucherEntry
-        DailyInsert
-        InsertAsNew
-        AuthRecord
-        duAdd
-        duUpdate
-        DatainsertMode
-        DatauPdateMode
-        daUpdate
-        OldDataMode
-        ForModify
-        Insert_Mode
-        enuModify
-        mInsert
-        dupAdd
-        dupEdit
-        DataInsert
-        iuInsertDefault
-        InsertFlag
-        UpdateFlag
         Delete
-        NewRecordMode
-        UpdateExisting
-        glUPDATEMODE_NEW
-        glUPDATEMODE_MODIFY
-        gAddNewRecord
-        dUpdate
-        conNew
-        conUpdate
-        InserMode
-        daAdd
-        daEdit
-        dCreateAuth
-        dModifyAuth
-        OnlyUpdate
-        DBADD
-        DBUPDATE
-        Save_Mode
-        AddData
-        InsertDataMode
-        Updating
-        AddCase
-        Save
-        UpdateLoan
-        eUpdate
-        eInsert
-        Updation
-        Insertion
-        Authorise
-        eduInsert
-        eduUpdate
-        Modified
-        giDataUpdateInsertMode
-        giDataUpdateRecordChange
-        FormAddMode
-        adAddNew
-        duAddNew
-        UpdateOnly
+        AuthoriseRecord
+        OverWrite
+        duForDailyVoucher
+        VoucherEntry
         duEnumUnlock
-        CBSAdd
-        Editing
-        Edit_Record
-        DataAddNew
-        ModifyAll
-        ForInsert
-        eInsertData
-        MonthEndInsert
-        MonthEndUpdate
         Main
-        RecUpdate
-        DataInsertion
-        DataUpdation
         Success
-        EnumInserted
-        enmInsert
-        enmUpdate
-        dINSERT
-        OnlyInsertUpdate
         InsertUpdateWithHistory
-        updateRs
-        newRow
-        NewDataUpdate
-        InsUpdtLedAc
-        InsertDB
-        Update_Record
-        EnumEditMode
-        cdAddMode
-        duInsert
-        schnew
-        schedit
-        UpdateMode_Add
-        RecordAuthorisation
-        ConIfNotExistsInsert
-        ConIfNotExistsUpdate
-        vbAdd
-        vbEdit
-        eInsertMode
-        eUpdateMode
-        Insert_Renamed
-        AddModeEnum
-        Inserted
-        duEnumAdd
-        giDataInsertMode
-        giDataAuthorise
-        Autherised
         InsertUpdate_SucessiveTransaction
-        ModeAddOnly
-        ModeAddNew
-        TransactionAdd
-        adModeAdd
-        enuAddNew
-        NewEnrty
-        dUpdateMode
-        dataModify
-        Edit_Mode
-        AuthorisationMode
-        Updatation
         INSERTUPDATE_DELAYEDPOSTING
-        enuNewDataMode
-        enmAddNew
-        RECORD_ADD
-        iCBS_FuncDelete
-        gAdd
-        dNewMode
-        dEditMode
-        msqAddLockerHistory
-        AddDataMode
-        Edited
-        duInsertUpdate
-        Insert_Only
         enuDuplicateData
-        InsertionMode
-        enuDataAdd
-        enuDataUpdate
-        CurrentData
-        Data_Insert
-        AddOnly
-        NewMode
-        DataAdd
-        Add_dm
-        i_AddRecord
-        i_ModifyRecord
         Customize
-        NewRec
-        FlagMod
-        ModifyCustLimitType
-        enInsert
         Validate
-        FreshInsert
-        InsertNewRec
-        RecordAdd
-        csAdd
-        UPD_Add
-        UPD_Ed
         Write
-        dupdAdd
-        UpdateMode_Edit
-        DataUpdate_ADD
-        DataUpdate_EDIT
-        Insert_1
-        CorrectionMode
-        InsertNewRecord
-        dModify
-        eInsertDataMode
-        eUpdateDataMode
-        InsertUpdates
-        DeleteOldRecord
-        eAddNew
-        ModeUpdate
         ModeNormal
         Immediate
-        mdlNEWMode
-        mdlEditMode
-        enuUpdateData
-        DeleteData
-        ModeAdd
-        dDATAADD
-        dDATAMODIFY
-        eDataAdd
-        DataUpdate
         ePass
-        eModify
         StandingInstruction
-        cbsInsert
-        EnumModeInsert
-        EnumModeUpdate
-        mtUpdate
-        mtInsert
-        cbsUpdate
-        giDataModeInsert
-        giDataModeUpdate
-        mdAddNew
-        daAddnew
-        mdUpdateRecord
-        mdNewRecord
-        enuAdd
-        enuAppend
-        iInsert
-        AuthoriseRecord
-        UpdateTable
-        InsertTable
-        AuthoriseData
-        InsertType
-        UpdateType
-        clsEdit
-        clsAdd
-        enmUAddNew
-        ADFUpdateMode
-        ADFAddMode
-        dAddNew
-        uCorrection
-        cNew
+        AddMode
         Complete
         LogChanges
-        updInsert
-        conAdd
-        UpdateValuesAfterNarration
-        heInsert
-        heUpdate
         i
         UpdateMaster
-        NewInsert
-        Initial_Data_Entry
-        AddRecord
-        EntryAuthorisation
-        DataUpdate_Update
-        DataUpdate_Insert
     End Enum
 
     Public Enum DDStatusEnum
@@ -2612,11 +2261,6 @@ Public Class EnumClass
     Public Enum DrCrEnum
         drTransaction
         crTransaction
-    End Enum
-
-    Public Enum DrCrIndicators
-        Debit
-        Credit
     End Enum
 
     Public Enum DupInstrStatusEnum
@@ -2981,14 +2625,6 @@ Public Class EnumClass
         enUserLogin
     End Enum
 
-    Public Enum ENUM_BANKNATURE
-        Investment
-        Bank_Union_Cooporative
-        Bank_Commercial
-        BankGroup
-        Bank_Union_Cooperative_Multiplic
-    End Enum
-
     Public Enum EnumAccountsLedgerBaseType
         GLPL
         RDAccount
@@ -3000,14 +2636,6 @@ Public Class EnumClass
 
     Public Enum enumBankCodes
         BKRDCC
-    End Enum
-
-    Public Enum EnumBankNature
-        CoOpBank
-        UrbanCoopBank
-        MultiCurrency
-        FINO
-        Petroleum
     End Enum
 
     Public Enum EnumBaseAcTypes
@@ -3029,15 +2657,6 @@ Public Class EnumClass
         Instrument
         Special
         Returned
-    End Enum
-
-    Public Enum EnumCrDr
-        Cr
-    End Enum
-
-    Public Enum EnumCreditDebit
-        Credit
-        Debit
     End Enum
 
     Public Enum EnumCrIntProcess
@@ -3151,13 +2770,6 @@ Public Class EnumClass
         DailyDepositPositionBMA
     End Enum
 
-    Public Enum EnumReports
-        NewAccountOpeningHD
-        CashierwiseSummaryScroll
-        REJECTION_REASON_REPORT
-        RETIRE_EMPLOYEE_AC_LIST
-    End Enum
-
     Public Enum EnumSignatoriesProcess
         Completed
     End Enum
@@ -3212,10 +2824,6 @@ Public Class EnumClass
 
     Public Enum EnumVoucherTypes
         Cash
-    End Enum
-
-    Public Enum EnumYesNo
-        Yes
     End Enum
 
     Public Enum eRequestID
@@ -3343,10 +2951,6 @@ Public Class EnumClass
     Public Enum GeneralStatusEnum
         Yes
         No
-    End Enum
-
-    Public Enum gEnumBankingNature
-        RBI_CBS
     End Enum
 
     Public Enum GetRecordConditionEnum
@@ -4010,6 +3614,7 @@ Public Class EnumClass
         TransferSettlement_DayEnd
         FAToA_c
         H2H_TRANSACTIONS
+        Pigmy
         Advances
         ODBC
         TBA
@@ -4020,6 +3625,7 @@ Public Class EnumClass
         ECSTransationModule
         Branch
         TermDepositModule
+        mtRemittance
         RDIntOrAgentComm
         SixPracticeModule
         BatchPosting
@@ -4082,6 +3688,7 @@ Public Class EnumClass
         Guarantee_Advances
         ModGuarantee
         BankGuarantee
+        Insurance
         Guarantee
         BankGuaranteeModule
         VTIBC
@@ -4235,6 +3842,7 @@ Public Class EnumClass
         CodeAlphaCode
         AllFields
         mlstWithRights
+        CodeOrder
         Show_Both_Name_And_Code
         Code_Branch_Name
         Code_Only
@@ -4256,6 +3864,7 @@ Public Class EnumClass
         ListCodeAndAcNoOnly
         RCZ
         ByDescr
+        CodeList
         Statics
         TypeCodeOnly
         TypeCodeName
@@ -4409,6 +4018,14 @@ Public Class EnumClass
     Public Enum PayOrderStatusEnum
         POIssued
         DrawnByCustomer
+    End Enum
+
+    Public Enum PenalRateTypeEnum
+        LimitRate
+        DocRate
+        StockRate
+        InsuranceRate
+        QISRate
     End Enum
 
     Public Enum PendingTransactionEnum
@@ -4926,6 +4543,7 @@ Public Class EnumClass
         ctRPT
         RPTTYPE_PDF
         RPT_Crystal
+        RPT_RPT
         RPT2
         RPT_REPORTDOCUMENT
         rptHOA
@@ -4995,6 +4613,7 @@ Public Class EnumClass
         ChangeLedgerBatchID
         Batches
         hisTransactionNo
+        ChangeAllLogBatchId
         EditBatchID
         ChangeHistoryNumber
         OthersAuto
@@ -5003,6 +4622,8 @@ Public Class EnumClass
         AddChanges
         chargesMaster
         FolderNumber
+        ClgScrollId
+        TDBatchNumber
         InterBranchTransferBatchNo
         CreditRatePatternLog
         Transaction_Number
@@ -5016,10 +4637,17 @@ Public Class EnumClass
         NextCustomerTypeControlChgNo
         ChangeHistoryBatchNo
         UpdateCorrectionBatch
+        CashOut
+        CashIn
+        SwitchOut
+        SwitchIn
+        Transfer
+        TDBkNo
         DelChnlParameters
         UniqueRunNo
         CorrectionBathchID
         ChangeSetNo
+        IntChangeTrailNumber
         XChanges
         ForwardBookingID
         Batch
@@ -5113,7 +4741,6 @@ Public Class EnumClass
         CHANGE_HISTORY
         TransNum
         Customer
-        TDBatchNumber
         ScrollIDs
         TDBatchNumbers
         SharedTransBatchNumbers
@@ -5230,6 +4857,7 @@ Public Class EnumClass
     End Enum
 
     Public Enum Status
+        Initiated
         Authorised
         Adjusted
         DeleteUpdate
@@ -5249,6 +4877,7 @@ Public Class EnumClass
     End Enum
 
     Public Enum StatusTypeEnum
+        Normal
         EffectedTransaction
         ReversedTransaction
     End Enum
@@ -5426,6 +5055,7 @@ Public Class EnumClass
 
     Public Enum TransactionCodesEnum
         Cash
+        CollectionTypeTrn
     End Enum
 
     Public Enum TransactionCrDrEnum
@@ -5552,6 +5182,8 @@ Public Class EnumClass
         CreditTransfer
         CashWithdrawal
         Contra
+        dtContraDebit
+        dtContraCredit
         Clearing
         LimitPayment
         TrnCr
@@ -5707,62 +5339,7 @@ Public Class EnumClass
 
     Public Enum TransactionPassRejectEnum
         Pass
-        Passed
         Reject
-        RejectTransaction
-        PassTransaction
-        dTrnPass
-        dTrnReject
-        Passing
-        chTransactionReject
-        Rejected
-        TransactionPass
-        TransactionReject
-        FOR_PASS
-        FOR_REJECT
-        Rejection
-        PassValue
-        RejectValue
-        PassTran
-        RejectTran
-        Pass_Record
-        enmPass
-        enmReject
-        dRejected
-        Pass_Authorise
-        PassCode
-        RejectCode
-        PassMode
-        RejectMode
-        PASS_TRANSACTION
-        REJECT_TRANSACTION
-        ePassFlag
-        eRejectFlag
-        RejectInd
-        PassInd
-        giTransactionPass
-        pntPass
-        pntReject
-        enuTransactionPassed
-        enuTransactionRejected
-        Reject_2
-        ePass
-        eReject
-        mPass
-        PassTrn
-        RejectTrn
-        PassTra
-        rejectTra
-        PassNo
-        PassYes
-        MSG_REJECT
-        MSG_PASS
-        Authorised
-        PassEnum
-        RejectT
-        FullPass
-        Authorise
-        tpReject
     End Enum
 
     Public Enum TransactionsEnum
@@ -5951,6 +5528,14 @@ Public Class EnumClass
         DebitCashLimit
         mCash
         cCash
+        CreditCash
+        CreditClearing
+        CreditTransfer
+        DebitCash
+        DebitClearing
+        DebitTransfer
+        AgainstClearing
+        OverDrawn
     End Enum
 
     Public Enum TransPrintAdviceEnum
@@ -6064,6 +5649,7 @@ Public Class EnumClass
         Remittance
         CBSPostings
         Loading
+        tsAuthorisation
         AdhocTrn
         JournalForeign
         FromEOD
@@ -6478,6 +6064,10 @@ Public Class EnumClass
         MATURED_DEPOSIT_COLLECTION
         COLLECTION_AGENT_COMMISSION
         Others
+        Other
+        PO
+        CR_Clearing
+        DR_Clearing
         vtTransfer
         NotSet
         NEFT
@@ -6687,6 +6277,10 @@ Public Class EnumClass
         ePayOrder
         eTransfer
         eTDInterestPayable
+        GovtPNCollnCash
+        GovtPNCollnTransfer
+        EBTTrn
+        ThirdPartyProdTrn
         Checkpoint
         NRETransaction
         PensionCashPayment
@@ -6696,6 +6290,7 @@ Public Class EnumClass
         cpcsCashPayment
         CashTransaction
         NostroCharges
+        PigmyTrans
         AccountClosing
         AccountInterestPayment
         AccountPremature
@@ -6721,6 +6316,8 @@ Public Class EnumClass
         MOFJV
         ClosingTypeATM
         TDClosing
+        ptBulkCash
+        ptExcessCash
         RDAgentComm
         RDInstallmentPayment
         None
@@ -6827,7 +6424,6 @@ Public Class EnumClass
         TDTransfer
         RDAQMTI
         Journal
-        Other
         BankCommisionVoucher
         DD_Commission
         IntApplInRecon
@@ -6956,7 +6552,6 @@ Public Class EnumClass
         LnAccountCr
         RDInstalmentCollection
         LN
-        PO
         [IN]
         CO
         REBO
@@ -7242,28 +6837,9 @@ Public Class EnumClass
         WithInterest
     End Enum
 
-    Public Enum YesNo
-        cYes
-        No
-        Yes
-    End Enum
-
     Public Enum YesNoEnum
-        Yes
-        Yes_
-        No
-    End Enum
-
-    Public Enum YesNoTypeEnum
-        Yes
-    End Enum
-
-    Public Enum YesOrNo
-        Yes
-    End Enum
-
-    Public Enum YNEnum
-        Yes
+        No = 0
+        Yes = 1
     End Enum
 
 End Class
