@@ -365,7 +365,7 @@ ByRef CrDepAmt As Decimal, ByRef iDays As Short, ByRef iMonth As Short, ByVal pI
             objDFD = New dFDInterestRate
             objDrunNo = New dRunningNumbers
             If rsMain Is Nothing Then rsMain = New DataTable
-            If UpdateMode = DataUpdateEnum.AddNew Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 iAuto = objDFD.GetAutoNo()
                 ' Loads rsMain for the new auto number so the table carries the columns that
                 ' NewRow needs. If a row already exists for that number, FillProperties
@@ -417,7 +417,7 @@ ByRef CrDepAmt As Decimal, ByRef iDays As Short, ByRef iMonth As Short, ByVal pI
             ' passed to the data layer.
             FillProperties()
             ' New patterns get a single history entry instead of field-by-field changes.
-            If UpdateMode = DataUpdateEnum.AddNew Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 'new pattern
                 ADDChangeHistory(9999, "FDInterestRate", "Auto", CStr(Me.Auto_Renamed), "New Pattern " & CStr(Me.Auto_Renamed) & "-" & CStr(PatternNumber), Me.Auto_Renamed, 0, _
                Me.Opr, Me.Opr, 1, CShort(Me.CorrectedNode), Me.Auto_Renamed, 0.0#, Nothing, Nothing, 0)

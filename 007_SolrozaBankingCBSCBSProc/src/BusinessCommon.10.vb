@@ -53,7 +53,7 @@ Partial Public Class BusinessCommon
                             ' pRetTrnType keeps the value passed in.
                             pRetTrnType = 26
                             .Authorised = 1
-                            mLock = .InsertUpdateRecord(DataUpdateEnum.EditRecord)
+                            mLock = .InsertUpdateRecord(DataUpdateEnum.Update)
                             ' Restore the original status so the later interest entries carry it;
                             ' only the converted cash voucher is saved as authorised.
                             .Authorised = lAuthorised
@@ -74,11 +74,11 @@ Partial Public Class BusinessCommon
                             ' amount, so their sum stays unchanged for the loan.
                             oDailyTrn.Accounts.AccountMaster.SilentInterest -= oDailyTrn.Amount
                             oDailyTrn.Accounts.LoanDetails.RecSilentInterest += oDailyTrn.Amount
-                            oDailyTrn.Accounts.AccountMaster.InsertUpdateRecord(DataUpdateEnum.EditRecord)
-                            oDailyTrn.Accounts.LoanDetails.InsertUpdateRecord(DataUpdateEnum.EditRecord)
+                            oDailyTrn.Accounts.AccountMaster.InsertUpdateRecord(DataUpdateEnum.Update)
+                            oDailyTrn.Accounts.LoanDetails.InsertUpdateRecord(DataUpdateEnum.Update)
                             ' Posted as a new record against the receivable GL account, alongside
                             ' the voucher already saved on the loan account.
-                            mLock = .InsertUpdateRecord(DataUpdateEnum.NewRecord)
+                            mLock = .InsertUpdateRecord(DataUpdateEnum.Insert)
                         ElseIf oDailyTrn.Accounts.AccountMaster.ClearBalance < 0 And oDailyTrn.Accounts.AccountMaster.ClearBalance + oDailyTrn.Amount > 0 And oDailyTrn.Accounts.AccountMaster.SilentInterest <> 0 And oDailyTrn.Accounts.AccountType.InterestReceivableGLAcno <> 0 Then
                             mLock = oDailyTrn.Accounts.GetRecordAll(pAcno, Nothing, 0, 0)
                             oDailyTrn.AcNo = pAcno
@@ -90,7 +90,7 @@ Partial Public Class BusinessCommon
                             oDailyTrn.Amount = Abs(oDailyTrn.Accounts.AccountMaster.ClearBalance)
                             oDailyTrn.TrnProcessType = TransProcessEnum.ManualCash
 
-                            mLock = oDailyTrn.InsertUpdateRecord(DataUpdateEnum.EditRecord)
+                            mLock = oDailyTrn.InsertUpdateRecord(DataUpdateEnum.Update)
 
                             pRetTrnType = 26
                             oDailyTrn.Amount = lAmount
@@ -101,7 +101,7 @@ Partial Public Class BusinessCommon
 
                             .Authorised = 1
 
-                            mLock = oDailyTrn.InsertUpdateRecord(DataUpdateEnum.NewRecord)
+                            mLock = oDailyTrn.InsertUpdateRecord(DataUpdateEnum.Insert)
 
                             .Authorised = lAuthorised
 
@@ -113,9 +113,9 @@ Partial Public Class BusinessCommon
                             oDailyTrn.AcNo = oDailyTrn.Accounts.AccountType.InterestReceivableGLAcno
                             oDailyTrn.Accounts.AccountMaster.SilentInterest -= oDailyTrn.Amount
                             oDailyTrn.Accounts.LoanDetails.RecSilentInterest += oDailyTrn.Amount
-                            oDailyTrn.Accounts.AccountMaster.InsertUpdateRecord(DataUpdateEnum.EditRecord)
-                            oDailyTrn.Accounts.LoanDetails.InsertUpdateRecord(DataUpdateEnum.EditRecord)
-                            mLock = .InsertUpdateRecord(DataUpdateEnum.NewRecord)
+                            oDailyTrn.Accounts.AccountMaster.InsertUpdateRecord(DataUpdateEnum.Update)
+                            oDailyTrn.Accounts.LoanDetails.InsertUpdateRecord(DataUpdateEnum.Update)
+                            mLock = .InsertUpdateRecord(DataUpdateEnum.Insert)
 
                         End If
                     End If

@@ -509,7 +509,7 @@ Partial Public Class BusinessCommon
                 .OrgCommCharges = OriginalCharges
                 ' False comes back only when the insert reports failure; exceptions are rethrown
                 ' wrapped.
-                If Not .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Add_Record) Then
+                If Not .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert) Then
                     AddRecToIncomeLekage = False
                 End If
             End With

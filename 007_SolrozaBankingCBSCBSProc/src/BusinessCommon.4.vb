@@ -120,7 +120,7 @@ Partial Public Class BusinessCommon
                                     .TrnAuto = 0
                                     .EntryTime = Now
                                     .AuthorisationTime = Now
-                                    .Authorised = YesNo.Yes
+                                    .Authorised = YesNoEnum.Yes
                                     .DenominationFlag = 0
                                     If objDaily.Amount <> 0 Then
                                         If Not objDaily.InsertUpdateRecord(DataUpdateEnum.InsertMode) Then
@@ -192,7 +192,7 @@ Partial Public Class BusinessCommon
                                 .TrnAuto = 0
                                 .EntryTime = Now
                                 .AuthorisationTime = Now
-                                .Authorised = YesNo.Yes
+                                .Authorised = YesNoEnum.Yes
                                 .DenominationFlag = 0
                                 If objDaily.Amount <> 0 Then
                                     If Not objDaily.InsertUpdateRecord(DataUpdateEnum.InsertMode) Then

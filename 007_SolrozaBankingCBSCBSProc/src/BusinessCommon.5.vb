@@ -1,7 +1,7 @@
 Imports Solroza.Banking.CBS.CBSData
 Imports Solroza.Banking.CBS.Enums.EnumClass
 Imports System.Drawing.Printing 'this is used to access the PaperSize class.
-Imports iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports System.Math
 Imports Solroza.Banking.CBS.Enums
 Imports System.Transactions

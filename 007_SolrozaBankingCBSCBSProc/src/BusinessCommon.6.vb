@@ -607,7 +607,7 @@ Partial Public Class BusinessCommon
                 If lngTotBal <> 0 And Val(objAccMaster.BCIssueCharges) <> 0 Then
                     objAccMaster.BCIssueCharges = CStr(Val(objAccMaster.BCIssueCharges) - lngBCIssueCharges)
                 End If
-                objAccMaster.InsertUpdateRecord(EnumClass.DataUpdateEnum.Modify)
+                objAccMaster.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
             End If
 
             'Apply interest for suspence account as loan a/c and save details in loandetails table
@@ -749,7 +749,7 @@ Partial Public Class BusinessCommon
                                 .SystemGenerated = EnumClass.SystemGenerated.True
                                 .Authorised = EnumClass.Authorised.True
                                 .TrnProcessType = EnumClass.TransProcessEnum.SystemGenEOD
-                                .InsertUpdateRecord(EnumClass.DataUpdateEnum.Add)
+                                .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                 .CurrencyCode = pobjDaily.CurrencyCode
                                 .AcNo = InterestReceivedAccount
                                 .CrDr = EnumClass.TransactionNatureEnum.Debit
@@ -759,7 +759,7 @@ Partial Public Class BusinessCommon
                                 .SystemGenerated = EnumClass.SystemGenerated.True
                                 .Authorised = EnumClass.Authorised.True
                                 .TrnProcessType = EnumClass.TransProcessEnum.SystemGenEOD
-                                .InsertUpdateRecord(EnumClass.DataUpdateEnum.Add)
+                                .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                             End With
                             objDaily.Dispose()
                             objDaily = Nothing
@@ -772,7 +772,7 @@ Partial Public Class BusinessCommon
                         pobjDaily.LoanRecPrinciple = pobjDaily.LoanRecPrinciple + lngCurrentRebate
                     End If
 
-                    objLoanDets.InsertUpdateRecord(EnumClass.DataUpdateEnum.Modify)
+                    objLoanDets.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                 End If
             End If
 

@@ -374,7 +374,7 @@ Partial Public Class BusinessCommon
     ''' <summary>
     ''' Gives "" when there is no matching statistics record.
     ''' </summary>
-    Public Function gStatisticsDescr(ByVal gStatTp As spStatictics, ByVal intCode As Short) As String
+    Public Function gStatisticsDescr(ByVal gStatTp As Enums.iEnumClass.spStatictics, ByVal intCode As Short) As String
         Dim objStatistics As bStatistics
         Try
             Dim strRetVal As String = ""

@@ -356,8 +356,8 @@ Public Class bECSClientMaster
 
         Try
             odECSClientMaster = New dECSClientMaster
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.SaveNew AndAlso rsMain Is Nothing Then rsMain = New DataTable
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.SaveNew Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert AndAlso rsMain Is Nothing Then rsMain = New DataTable
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' Reloads the table with record 0 to get the column layout. FillRs writes into
                 ' Rows(0), so this relies on the lookup for 0 returning no rows; the added row
                 ' then becomes row 0. With no rows, GetRecord leaves the properties alone, so

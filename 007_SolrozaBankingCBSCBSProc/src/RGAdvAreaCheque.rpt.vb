@@ -228,7 +228,7 @@ Public Class bAdvanceCheques
 			Dim nrow As DataRow
 			If rsMain Is Nothing Then rsMain = New DataTable
 
-			If UpdateMode = DataUpdateEnum.InsertMode Then
+			If UpdateMode = DataUpdateEnum.Insert Then
 				' Replaces rsMain with the stored rows for this account, date and cheque. The
 				' new row is then added to that table.
 				GetRecord(Acno, TrnDate, ChequeNo)

@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 Imports Solroza.Banking.CBS.CBSData
 Imports Solroza.Banking.CBS.Enums
-Imports Solroza.Banking.CBS.CBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports System.Data.OleDb
 Imports System.Data.SqlClient
 Imports Solroza.Banking.CBS.Enums.EnumClass
@@ -293,7 +293,7 @@ Public Class STaxPatterns
                ' Add. If the lookup returns Nothing, the caller's mode is kept.
                If Not rsListOfRec Is Nothing Then
                    If rsListOfRec.Rows.Count > 0 Then
-                       UpdateMode = DataUpdateEnum.Edit
+                       UpdateMode = DataUpdateEnum.Update
                        For Each rw As DataRow In rsListOfRec.Rows
                            ' Every stored row's Auto must also be present in dtDetail, or the
                            ' lookup in RecordChanges finds no row and fails.
@@ -308,7 +308,7 @@ Public Class STaxPatterns
                        If objData.InsertUpdateRecord(rsListOfRec) Then
                        End If
                    Else
-                       UpdateMode = DataUpdateEnum.Add
+                       UpdateMode = DataUpdateEnum.Insert
                    End If
                End If
 
@@ -318,7 +318,7 @@ Public Class STaxPatterns
                For i As Short = 0 To dtDetail.Rows.Count - 1
                    mvarAuto = dtDetail.Rows(i).Item("Auto")
                    mvarTaxCode = dtDetail.Rows(i).Item("TaxCode")
-                   If UpdateMode = DataUpdateEnum.Add Then
+                   If UpdateMode = DataUpdateEnum.Insert Then
                        ' Only the first slab starts from PatternCode 0. Later slabs keep the
                        ' PatternCode that FillProperties read back after the previous save, so
                        ' all slabs of a new pattern share one code.
@@ -327,12 +327,12 @@ Public Class STaxPatterns
                        End If
                        mvarSlab = 0
                    End If
-                   If UpdateMode = DataUpdateEnum.Edit Then
+                   If UpdateMode = DataUpdateEnum.Update Then
                        ' When the row is found, GetRecord loads it into the properties,
                        ' overwriting the TaxCode read above before the list values are applied.
                        Dim bFound As Boolean = GetRecord(mvarAuto)
                        If Not bFound Then
-                           UpdateMode = DataUpdateEnum.Add
+                           UpdateMode = DataUpdateEnum.Insert
                            mvarSlab = 0
                        End If
                    End If
@@ -360,7 +360,7 @@ Public Class STaxPatterns
                    mvarExemption = dtDetail.Rows(i).Item("Exemption")
                    ' Every slab is saved as a new row whatever UpdateMode says, so the mode only
                    ' decides how PatternCode and Slab are prepared.
-                   InsertUpdateRecord(DataUpdateEnum.Add)
+                   InsertUpdateRecord(DataUpdateEnum.Insert)
                Next
 
                If strAddOnTypeList <> "" Then
@@ -431,8 +431,8 @@ Public Class STaxPatterns
                Dim objData As New CBSData.dSTaxPatterns
                ' Add relies on GetRecord(0) returning no rows. The new row is then Rows(0), which
                ' is the row FillRs writes to.
-               If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Add Then GetRecord(0)
-               If UpdateMode = DataUpdateEnum.Add Then
+               If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then GetRecord(0)
+               If UpdateMode = DataUpdateEnum.Insert Then
                    dr = rsMain.NewRow()
                    rsMain.Rows.Add(dr)
                Else

@@ -122,10 +122,10 @@ Public Class TaxAddOns
             ' Or evaluates both sides. On Add, or when nothing is loaded yet, rsMain is reloaded
             ' for the current tax and pattern codes with item code 0, and the result is not
             ' checked.
-            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Add Then
+            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 GetRecord(mvarTaxCode, mvarPatternCode, 0)
             End If
-            If UpdateMode = EnumClass.DataUpdateEnum.Add Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 dr = rsMain.NewRow()
                 rsMain.Rows.Add(dr)
             Else

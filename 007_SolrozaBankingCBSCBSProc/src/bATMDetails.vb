@@ -186,12 +186,12 @@ Public Class bATMDetails
         Dim rsRecord As DataRow
         Try
             objData = New Solroza.Banking.CBS.CBSData.dATMDetails
-            If UpdateMode = EnumClass.DataUpdateEnum.Create Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 If rsMain Is Nothing Then
                     rsMain = New DataTable
                 End If
             End If
-            If UpdateMode = EnumClass.DataUpdateEnum.Create Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' This lookup replaces rsMain, so the New DataTable above is discarded. The new
                 ' row is built from the returned table's columns.
                 Call GetRecord("0", "INR")
@@ -206,7 +206,7 @@ Public Class bATMDetails
             ' Reloads the properties from the saved row. For example, a blank SMSRespAddress that
             ' was stored as DBNull comes back as "".
             Call FillProperties()
-            If UpdateMode = EnumClass.DataUpdateEnum.Create Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 Dim objCurrency As bCurrency
                 Dim currencyCode As Integer
                 objCurrency = New bCurrency

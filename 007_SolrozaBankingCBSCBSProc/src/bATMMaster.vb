@@ -188,14 +188,14 @@ Public Class bATMMaster
     Public Function InsertUpdateRecord(ByRef UpdateMode As EnumClass.DataUpdateEnum) As Boolean
         Try
             Dim clsDs As New dATMMaster
-            If rsMain Is Nothing OrElse UpdateMode = EnumClass.DataUpdateEnum.AddMode Then
+            If rsMain Is Nothing OrElse UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
             End If
             ' The lookup on "0" reloads rsMain so the new row gets the columns the data layer
             ' returns.
-            If UpdateMode = EnumClass.DataUpdateEnum.AddMode Then GetRecord("0")
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then GetRecord("0")
             Dim rsRow As DataRow
-            If UpdateMode = EnumClass.DataUpdateEnum.AddMode Then  'if datarowstate is added
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then  'if datarowstate is added
                 'Assign Values to Columns
                 rsRow = rsMain.NewRow
                 rsMain.Rows.Add(rsRow)

@@ -101,7 +101,7 @@ Public Class bAcAccessRights
             With rsMain
                 Dim myCurrentRow As DataRow
                 Try
-                    If UpdateMode = DataUpdateEnum.enuInsertData Then
+                    If UpdateMode = DataUpdateEnum.Insert Then
                         myCurrentRow = .NewRow()
                         myCurrentRow.Item("OperatorId") = OperatorId
                         myCurrentRow.Item("AcNo") = AcNo
@@ -161,7 +161,7 @@ Public Class bAcAccessRights
             End If
             ' Run only to load the table for key (0, 0, 0), and its result is ignored. FillRs adds
             ' the new row to that table.
-            If UpdateMode = DataUpdateEnum.enuInsertData Then GetRecord(0, 0, 0)
+            If UpdateMode = DataUpdateEnum.Insert Then GetRecord(0, 0, 0)
             FillRs(UpdateMode)
             InsertUpdateRecord = objData.InsertUpdateRecord(rsMain)
             If InsertUpdateRecord Then

@@ -166,7 +166,7 @@ Partial Public Class bAcClosing
                 'Inserting DDPO status
 
                 If DailyTrans.IsValid Then
-                    If DailyTrans.InsertUpdateRecord(EnumClass.DataUpdateEnum.INSERT_RECORD) Then
+                    If DailyTrans.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert) Then
                         DDPOAuto = DailyTrans.TrnAuto
                     Else
 
@@ -195,7 +195,7 @@ Partial Public Class bAcClosing
                         IsValid = False
                         Exit Try
                     Else
-                        If Not CashierTrn.InsertUpdateRecord(EnumClass.DataUpdateEnum.INSERT_RECORD, False, 0) Then
+                        If Not CashierTrn.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert, False, 0) Then
                             ErrorStr = ErrorStr & CashierTrn.ErrorStr & "|"
                             MarkAcAsClose = False
                             IsValid = False
@@ -284,7 +284,7 @@ Partial Public Class bAcClosing
             If Not CashierTrn Is Nothing Then
                 CashierAuto = CashierTrn.Auto
             End If
-            InsertUpdateRecord(EnumClass.DataUpdateEnum.INSERT_RECORD)
+            InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
 
             MarkAcAsClose = True
         Catch ex As Exception

@@ -111,7 +111,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                 rsMain = New DataTable
                 GetRecord(Me.Acno)
             End If
-            If UpdateMode = DataUpdateEnum.NewDataMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' FillRs fills Rows(0), so the table loaded for account 0 must be empty for the
                 ' added row to be the one filled and inserted.

@@ -238,7 +238,7 @@ Public Class bAcTypeRecoveryPara
             End If
             ' If type 0 exists, Rows(0) is that existing row, and FillRs writes into it instead of
             ' the added row.
-            If UpdateMode = DataUpdateEnum.NewDataMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 GetRecord(0)
                 Dim r As DataRow = rsMain.NewRow
                 rsMain.Rows.Add(r)

@@ -414,7 +414,7 @@ Partial Public Class bAccountCodes
             ' A new entry, or no table at all, discards whatever rsMain held and appends a fresh
             ' row to the table GetRecord(0) returns. FillRs writes Rows(0), which is this new row
             ' only when GetRecord(0) found no rows.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.NewEntry Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord(0)
                 Rec_Main = rsMain.NewRow
@@ -426,7 +426,7 @@ Partial Public Class bAccountCodes
             ' Must run before FillRs. At this point the old values are still in rsMain's row and
             ' the new ones are only in the properties. Once FillRs copies the properties over,
             ' both sides match and no history would be written.
-            If AddEdit = AcAddEditEnum.Edit Then
+            If AddEdit = AcAddEditEnum.Modify Then
                 RecordChanges()
             End If
 
@@ -516,24 +516,24 @@ Partial Public Class bAccountCodes
                     ' bDataChanged is only ever set True here, never cleared. Once any change has
                     ' been seen it stays True for the life of the instance.
                     bDataChanged = True
-                    objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "PassingIndicator", pPassingIndicator, "Old Passing Indicator : " & gStatisticsDescr(spStatictics.PassingIndicator, pPassingIndicator), PassingIndicator, "New Passing Indicator : " & gStatisticsDescr(spStatictics.PassingIndicator, PassingIndicator), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
+                    objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "PassingIndicator", pPassingIndicator, "Old Passing Indicator : " & gStatisticsDescr(iEnumClass.spStatictics.PassingIndicator, pPassingIndicator), PassingIndicator, "New Passing Indicator : " & gStatisticsDescr(iEnumClass.spStatictics.PassingIndicator, PassingIndicator), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
                 End If
                 If pAgentCode <> AgentCode Then
                     bDataChanged = True
-                    objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "AgentCode", pAgentCode, "Old Agent Code : " & gStatisticsDescr(spStatictics.AgentCode, pAgentCode), AgentCode, "New Agent Code : " & gStatisticsDescr(spStatictics.AgentCode, AgentCode), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
+                    objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "AgentCode", pAgentCode, "Old Agent Code : " & gStatisticsDescr(iEnumClass.spStatictics.AgentCode, pAgentCode), AgentCode, "New Agent Code : " & gStatisticsDescr(iEnumClass.spStatictics.AgentCode, AgentCode), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
                 End If
                 If pNRICode <> NRICode Then
                     bDataChanged = True
-                    objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "NRICode", pNRICode, "Old NRC Code : " & gStatisticsDescr(spStatictics.NRCCode, pNRICode), NRICode, "New NRC Code : " & gStatisticsDescr(spStatictics.NRCCode, NRICode), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
+                    objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "NRICode", pNRICode, "Old NRC Code : " & gStatisticsDescr(iEnumClass.spStatictics.NRCCode, pNRICode), NRICode, "New NRC Code : " & gStatisticsDescr(iEnumClass.spStatictics.NRCCode, NRICode), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
                 End If
                 If pAuthority <> Authority Then
                     bDataChanged = True
-                    objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "Authority", pAuthority, "Old Authority Code : " & gStatisticsDescr(spStatictics.AuthorityCode, pAuthority), Authority, "New Authority Code : " & gStatisticsDescr(spStatictics.AuthorityCode, Authority), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
+                    objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "Authority", pAuthority, "Old Authority Code : " & gStatisticsDescr(iEnumClass.spStatictics.Authority, pAuthority), Authority, "New Authority Code : " & gStatisticsDescr(iEnumClass.spStatictics.Authority, Authority), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
                 End If
 
                 If pMRTP <> MRTP Then
                     bDataChanged = True
-                    objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "MRTP", pMRTP, "Old MRTP Code : " & gStatisticsDescr(spStatictics.MRTPCode, pMRTP), MRTP, "New MRTP Code : " & gStatisticsDescr(spStatictics.MRTPCode, MRTP), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
+                    objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "MRTP", pMRTP, "Old MRTP Code : " & gStatisticsDescr(iEnumClass.spStatictics.MRTP, pMRTP), MRTP, "New MRTP Code : " & gStatisticsDescr(iEnumClass.spStatictics.MRTP, MRTP), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
                 End If
                 If pSSI <> SSI Then
                     bDataChanged = True
@@ -544,64 +544,64 @@ Partial Public Class bAccountCodes
                     If GetBankNature() = BankNature.MicroFinance Then
                         pSSIorSME = "SME"
                     End If
-                    objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "SSI", pSSI, "Old " & pSSIorSME & " Code : " & gStatisticsDescr(spStatictics.SSICode, pSSI), SSI, "New " & pSSIorSME & " Code : " & gStatisticsDescr(spStatictics.SSICode, SSI), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
+                    objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "SSI", pSSI, "Old " & pSSIorSME & " Code : " & gStatisticsDescr(iEnumClass.spStatictics.SSI, pSSI), SSI, "New " & pSSIorSME & " Code : " & gStatisticsDescr(iEnumClass.spStatictics.SSI, SSI), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
                 End If
                 If pIndustry <> Industry Then
                     bDataChanged = True
-                    objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "Industry", pIndustry, "Old Industry : " & gStatisticsDescr(spStatictics.Industry_, pIndustry), Industry, "New Industry : " & gStatisticsDescr(spStatictics.Industry_, Industry), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
+                    objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "Industry", pIndustry, "Old Industry : " & gStatisticsDescr(iEnumClass.spStatictics.Industry, pIndustry), Industry, "New Industry : " & gStatisticsDescr(iEnumClass.spStatictics.Industry, Industry), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
                 End If
                 If pHealth <> Health Then
                     bDataChanged = True
-                    objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "Health", pHealth, "Old Health Code : " & gStatisticsDescr(spStatictics.HealthCode, pHealth), Health, "New Health Code : " & gStatisticsDescr(spStatictics.HealthCode, Health), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
+                    objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "Health", pHealth, "Old Health Code : " & gStatisticsDescr(iEnumClass.spStatictics.Health, pHealth), Health, "New Health Code : " & gStatisticsDescr(iEnumClass.spStatictics.Health, Health), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
                 End If
                 If pTwentyPoint <> TwentyPoint Then
                     bDataChanged = True
-                    objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "TwentyPoint", pTwentyPoint, "Old 20 Point Code : " & gStatisticsDescr(spStatictics.TwentyPointCode, pTwentyPoint), TwentyPoint, "New 20 Point Code : " & gStatisticsDescr(spStatictics.TwentyPointCode, TwentyPoint), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
+                    objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "TwentyPoint", pTwentyPoint, "Old 20 Point Code : " & gStatisticsDescr(iEnumClass.spStatictics.TwentyPoint, pTwentyPoint), TwentyPoint, "New 20 Point Code : " & gStatisticsDescr(iEnumClass.spStatictics.TwentyPoint, TwentyPoint), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
                 End If
                 If pPurpose <> Purpose Then
                     bDataChanged = True
-                    objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "Purpose", pPurpose, "Old Purpose Code : " & gStatisticsDescr(spStatictics.PurposeCode, pPurpose), Purpose, "New Purpose Code : " & gStatisticsDescr(spStatictics.PurposeCode, Purpose), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
+                    objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "Purpose", pPurpose, "Old Purpose Code : " & gStatisticsDescr(iEnumClass.spStatictics.Purpose, pPurpose), Purpose, "New Purpose Code : " & gStatisticsDescr(iEnumClass.spStatictics.Purpose, Purpose), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
                 End If
 
                 If pSCC <> SCC Then
                     bDataChanged = True
-                    objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "SCC", pSCC, "Old SCC Code : " & gStatisticsDescr(spStatictics.SCC_, pSCC), SCC, "New SCC Code : " & gStatisticsDescr(spStatictics.SCC_, SCC), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
+                    objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "SCC", pSCC, "Old SCC Code : " & gStatisticsDescr(iEnumClass.spStatictics.SCC, pSCC), SCC, "New SCC Code : " & gStatisticsDescr(iEnumClass.spStatictics.SCC, SCC), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
                 End If
                 If pSccClassification <> SccClassification Then
                     bDataChanged = True
-                    objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "SccClassification", pSccClassification, "Old SccClassification Code : " & gStatisticsDescr(spStatictics.SCCClassificationCode, pSccClassification), SccClassification, "New SccClassification Code : " & gStatisticsDescr(spStatictics.SCCClassificationCode, SccClassification), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
+                    objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "SccClassification", pSccClassification, "Old SccClassification Code : " & gStatisticsDescr(iEnumClass.spStatictics.SccClassification, pSccClassification), SccClassification, "New SccClassification Code : " & gStatisticsDescr(iEnumClass.spStatictics.SccClassification, SccClassification), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
                 End If
                 If pPrioritySector <> PrioritySector Then
                     bDataChanged = True
-                    objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "PrioritySector", pPrioritySector, "Old Priority Sector Code : " & gStatisticsDescr(spStatictics.PrioritySectorCode, pPrioritySector), PrioritySector, "New Priority Sector Code : " & gStatisticsDescr(spStatictics.PrioritySectorCode, PrioritySector), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
+                    objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "PrioritySector", pPrioritySector, "Old Priority Sector Code : " & gStatisticsDescr(iEnumClass.spStatictics.PrioritySector, pPrioritySector), PrioritySector, "New Priority Sector Code : " & gStatisticsDescr(iEnumClass.spStatictics.PrioritySector, PrioritySector), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
                 End If
                 If pGovtGuarantee <> GovtGuarantee Then
                     bDataChanged = True
-                    objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "GovtGuarantee", pGovtGuarantee, "Old Govt Guarantee Code : " & gStatisticsDescr(spStatictics.Government_Guarantee, pGovtGuarantee), GovtGuarantee, "New Govt Guarantee Code : " & gStatisticsDescr(spStatictics.Government_Guarantee, GovtGuarantee), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
+                    objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "GovtGuarantee", pGovtGuarantee, "Old Govt Guarantee Code : " & gStatisticsDescr(iEnumClass.spStatictics.GovernmentGuarantee, pGovtGuarantee), GovtGuarantee, "New Govt Guarantee Code : " & gStatisticsDescr(iEnumClass.spStatictics.GovernmentGuarantee, GovtGuarantee), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
                 End If
                 If pSegment <> Segment Then
                     bDataChanged = True
-                    objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "Segment", pSegment, "Old Segment Code : " & gStatisticsDescr(spStatictics.CustomerSegment, pSegment), Segment, "New Segment Code : " & gStatisticsDescr(spStatictics.CustomerSegment, Segment), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
+                    objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "Segment", pSegment, "Old Segment Code : " & gStatisticsDescr(iEnumClass.spStatictics.Segment, pSegment), Segment, "New Segment Code : " & gStatisticsDescr(iEnumClass.spStatictics.Segment, Segment), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
                 End If
                 If pFreezingInd <> FreezingInd Then
                     bDataChanged = True
-                    objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "FreezingInd", pFreezingInd, "Old Freezing Ind Code : " & gStatisticsDescr(spStatictics.FreezingIndCode, pFreezingInd), FreezingInd, "New Freezing Ind Code : " & gStatisticsDescr(spStatictics.FreezingIndCode, FreezingInd), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
+                    objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "FreezingInd", pFreezingInd, "Old Freezing Ind Code : " & gStatisticsDescr(iEnumClass.spStatictics.FreezingIndicator, pFreezingInd), FreezingInd, "New Freezing Ind Code : " & gStatisticsDescr(iEnumClass.spStatictics.FreezingIndicator, FreezingInd), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
                 End If
                 If pActivityCode <> ActivityCode Then
                     bDataChanged = True
-                    objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "ActivityCode", pActivityCode, "Old Activity Code : " & gStatisticsDescr(spStatictics.ActivityCode, pActivityCode), ActivityCode, "New Activity Code : " & gStatisticsDescr(spStatictics.ActivityCode, ActivityCode), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
+                    objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "ActivityCode", pActivityCode, "Old Activity Code : " & gStatisticsDescr(iEnumClass.spStatictics.ActivityCode, pActivityCode), ActivityCode, "New Activity Code : " & gStatisticsDescr(iEnumClass.spStatictics.ActivityCode, ActivityCode), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
                 End If
                 If pDirectorCode <> DirectorCode Then
                     bDataChanged = True
-                    objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "DirectorCode", pDirectorCode, "Old Director Code : " & gStatisticsDescr(spStatictics.DirectorCode, pDirectorCode), DirectorCode, "New Director Code : " & gStatisticsDescr(spStatictics.DirectorCode, DirectorCode), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
+                    objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "DirectorCode", pDirectorCode, "Old Director Code : " & gStatisticsDescr(iEnumClass.spStatictics.DirectorCode, pDirectorCode), DirectorCode, "New Director Code : " & gStatisticsDescr(iEnumClass.spStatictics.DirectorCode, DirectorCode), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
                 End If
                 If pCreditGrade <> CreditGrade Then
                     bDataChanged = True
-                    objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "CreditGrade", pCreditGrade, "Old Credit Grade : " & gStatisticsDescr(spStatictics.CreditGradeCode, pCreditGrade), CreditGrade, "New Credit Grade : " & gStatisticsDescr(spStatictics.CreditGradeCode, CreditGrade), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
+                    objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "CreditGrade", pCreditGrade, "Old Credit Grade : " & gStatisticsDescr(iEnumClass.spStatictics.CreditGradeCode, pCreditGrade), CreditGrade, "New Credit Grade : " & gStatisticsDescr(iEnumClass.spStatictics.CreditGradeCode, CreditGrade), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
                 End If
                 If pRelWithDirector <> RelWithDirector Then
                     bDataChanged = True
-                    objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "RelWithDirector", pRelWithDirector, "Old Rel With Director : " & gStatisticsDescr(spStatictics.RelationWithDirector, pRelWithDirector), RelWithDirector, "New Rel With Director : " & gStatisticsDescr(spStatictics.RelationWithDirector, RelWithDirector), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
+                    objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "RelWithDirector", pRelWithDirector, "Old Rel With Director : " & gStatisticsDescr(iEnumClass.spStatictics.RelationWithDirector, pRelWithDirector), RelWithDirector, "New Rel With Director : " & gStatisticsDescr(iEnumClass.spStatictics.RelationWithDirector, RelWithDirector), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
                 End If
 
 
@@ -688,7 +688,7 @@ Partial Public Class bAccountCodes
             If blnPassValue Then
                 If pintIndustry > 0 Then
                     Dim objDB As New dStatistics
-                    pValue = objDB.getRiskLevelandPoints(pintIndustry, spStatictics.Industry_, bytAccountRiskType)
+                    pValue = objDB.getRiskLevelandPoints(pintIndustry, iEnumClass.spStatictics.Industry, bytAccountRiskType)
                     intAccountRiskScore = intAccountRiskScore + pValue
                     ' The highest level wins, so a later lookup with a lower level never lowers
                     ' the category.
@@ -700,7 +700,7 @@ Partial Public Class bAccountCodes
                 End If
                 If GetIntegerValue(pintSector) > 0 Then
                     Dim objDB As New dStatistics
-                    pValue = objDB.getRiskLevelandPoints(pintSector, spStatictics.PrioritySectorCode, bytAccountRiskType)
+                    pValue = objDB.getRiskLevelandPoints(pintSector, iEnumClass.spStatictics.PrioritySector, bytAccountRiskType)
                     intAccountRiskScore = intAccountRiskScore + pValue
                     If bytAccountRiskType > bytCustomerRiskType Then
                         bytCustomerRiskType = bytAccountRiskType
@@ -714,7 +714,7 @@ Partial Public Class bAccountCodes
 
                     If GetIntegerValue(rsTemp.Rows(0).Item("Occupation")) > 0 Then
                         Dim objDB As New dStatistics
-                        pValue = objDB.getRiskLevelandPoints(GetIntegerValue(rsTemp.Rows(0).Item("Occupation")), spStatictics.Occupation, bytAccountRiskType)
+                        pValue = objDB.getRiskLevelandPoints(GetIntegerValue(rsTemp.Rows(0).Item("Occupation")), iEnumClass.spStatictics.Occupation, bytAccountRiskType)
                         intAccountRiskScore = intAccountRiskScore + pValue
                         If bytAccountRiskType > bytCustomerRiskType Then
                             bytCustomerRiskType = bytAccountRiskType
@@ -722,7 +722,7 @@ Partial Public Class bAccountCodes
                     End If
                     If GetIntegerValue(rsTemp.Rows(0).Item("Constitution")) > 0 Then
                         Dim objDB As New dStatistics
-                        pValue = objDB.getRiskLevelandPoints(GetIntegerValue(rsTemp.Rows(0).Item("Constitution")), spStatictics.Constitution, bytAccountRiskType)
+                        pValue = objDB.getRiskLevelandPoints(GetIntegerValue(rsTemp.Rows(0).Item("Constitution")), iEnumClass.spStatictics.Constitution, bytAccountRiskType)
                         intAccountRiskScore = intAccountRiskScore + pValue
                         If bytAccountRiskType > bytCustomerRiskType Then
                             bytCustomerRiskType = bytAccountRiskType

@@ -385,7 +385,7 @@ Public Class bAccountFreez
         Try
             rsTmp = New Solroza.Banking.CBS.CBSData.dAccountFreez
 
-            If rsMain Is Nothing OrElse UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.NewDataMode Then
+            If rsMain Is Nothing OrElse UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' Loads the result for Auto 0 so that rsMain gets the table's columns.
                 ' GetRecordByAuto replaces rsMain with that result.
@@ -461,7 +461,7 @@ Public Class bAccountFreez
                 Return False
             End If
 
-            If pPassReject = EnumClass.TransactionPassRejectEnum.Passed Then
+            If pPassReject = EnumClass.TransactionPassRejectEnum.Pass Then
 
                 ' Approval needs a supervisor who is not the entry operator. The reject path below
                 ' does not make this check.
@@ -476,7 +476,7 @@ Public Class bAccountFreez
                 ' The freeze record is saved before the account is changed. If the save returns
                 ' False, the account is left untouched. If the account update throws, the record
                 ' is already stored as authorised.
-                chk = InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateDataMode)
+                chk = InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
 
                 If chk Then
                     rsTemp = New Solroza.Banking.CBS.CBSData.dAccountFreez
@@ -496,7 +496,7 @@ Public Class bAccountFreez
                 FreezAuthoNode = pAuthoNode
                 FreezAuthorisetime = Now
                 Status = Solroza.Banking.CBS.Enums.EnumClass.AcFreezEnum.FreezRejected
-                chk = InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateDataMode)
+                chk = InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
 
             End If
 
@@ -531,7 +531,7 @@ Public Class bAccountFreez
                 Return False
             End If
 
-            If pPassReject = EnumClass.TransactionPassRejectEnum.Passed Then
+            If pPassReject = EnumClass.TransactionPassRejectEnum.Pass Then
 
                 ' Approval needs a supervisor who is not the operator who entered the unfreeze.
                 ' The reject path does not make this check.
@@ -545,7 +545,7 @@ Public Class bAccountFreez
                 UnFreezAuthorisetime = Now
                 ' As with freezing, the record is saved first, and the account is only updated
                 ' when that save returns True.
-                chk = InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateDataMode)
+                chk = InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
 
                 If chk Then
                     rsTemp = New Solroza.Banking.CBS.CBSData.dAccountFreez
@@ -564,7 +564,7 @@ Public Class bAccountFreez
                 UnFreezAuthoNode = pAuthoNode
                 UnFreezAuthorisetime = Now
                 Status = Solroza.Banking.CBS.Enums.EnumClass.AcFreezEnum.UNFreezRejected
-                chk = InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateDataMode)
+                chk = InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
 
             End If
 

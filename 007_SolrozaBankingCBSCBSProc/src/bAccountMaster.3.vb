@@ -1,5 +1,5 @@
 Imports System.Data.SqlClient
-Imports iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports Solroza.Banking.CBS.CBSData
 Imports System.Security.Cryptography
 Partial Public Class bAccountMaster

@@ -52,7 +52,7 @@ Partial Public Class bAccountMaster
             Dim objMain As New dAccountMaster
             ' For a new record, GetRecord reloads rsMain so the table has its columns before a
             ' blank row is appended for FillRs to fill.
-            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.NewRecord Then
+            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord(Acno)
                 Dim drMain As DataRow
@@ -61,7 +61,7 @@ Partial Public Class bAccountMaster
             End If
 
             ' RecordChanges runs before FillRs, while rsMain still holds the values as loaded.
-            If AddEdit = EnumClass.AcAddEditEnum.AcEdit Then
+            If AddEdit = EnumClass.AcAddEditEnum.Modify Then
                 bDataChanged = False
                 Call RecordChanges()
             End If
@@ -72,7 +72,7 @@ Partial Public Class bAccountMaster
             InsertUpdateRecord = objMain.InsertUpdateRecord(rsMain)
 
             'Generate QIS post - update 
-            If UpdateMode = EnumClass.DataUpdateEnum.NewRecord AndAlso QISApplicable = YesNoEnum.Yes Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert AndAlso QISApplicable = YesNoEnum.Yes Then
                 ' The schedule is built only after the insert, and only for new records with
                 ' QISApplicable set to Yes.
                 Call GenerateQISSchedule()

@@ -309,15 +309,15 @@ Partial Public Class bAccountMaster
                 ' The value fields keep the raw indicator code. The gStatisticsDescr lookup
                 ' appears only in the description text, one lookup for the old code and one for
                 ' the new.
-                objHist.AddChanges(BranchCode, iCorrectionBatchID, "AccountMaster", "InterestIndCr", (lngOldIndicator), "Old Cr Indicator: " & gStatisticsDescr(spStatictics.intstCr, lngOldIndicator), Me.InterestIndCr, "New Cr Indicator: " & gStatisticsDescr(spStatictics.intstCr, Me.InterestIndCr), Acno, 0, varCurrWD, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, ProcessModified, Nothing)
+                objHist.AddChanges(BranchCode, iCorrectionBatchID, "AccountMaster", "InterestIndCr", (lngOldIndicator), "Old Cr Indicator: " & gStatisticsDescr(iEnumClass.spStatictics.CrIntIndicator, lngOldIndicator), Me.InterestIndCr, "New Cr Indicator: " & gStatisticsDescr(iEnumClass.spStatictics.CrIntIndicator, Me.InterestIndCr), Acno, 0, varCurrWD, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, ProcessModified, Nothing)
             End If
             If lngOldDrInd <> Me.InterestIndDr Then
                 bDataChanged = True
-                objHist.AddChanges(BranchCode, iCorrectionBatchID, "AccountMaster", "InterestIndDr", (lngOldDrInd), "Old Dr Indicator : " & gStatisticsDescr(spStatictics.intstDr, lngOldDrInd), Me.InterestIndDr, "New Dr Indicator: " & gStatisticsDescr(spStatictics.intstDr, Me.InterestIndDr), Acno, 0, varCurrWD, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, ProcessModified, Nothing)
+                objHist.AddChanges(BranchCode, iCorrectionBatchID, "AccountMaster", "InterestIndDr", (lngOldDrInd), "Old Dr Indicator : " & gStatisticsDescr(iEnumClass.spStatictics.DrIntIndicator, lngOldDrInd), Me.InterestIndDr, "New Dr Indicator: " & gStatisticsDescr(iEnumClass.spStatictics.DrIntIndicator, Me.InterestIndDr), Acno, 0, varCurrWD, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, ProcessModified, Nothing)
             End If
             If lngOldPenalInd <> Me.InterestIndPenal Then
                 bDataChanged = True
-                objHist.AddChanges(BranchCode, iCorrectionBatchID, "AccountMaster", "InterestIndPenal", (lngOldPenalInd), "Old Pnl Indicator: " & gStatisticsDescr(spStatictics.intstPenal, lngOldPenalInd), Me.InterestIndPenal, "New Pnl Indicator : " & gStatisticsDescr(spStatictics.intstPenal, Me.InterestIndPenal), Acno, 0, varCurrWD, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, ProcessModified, Nothing)
+                objHist.AddChanges(BranchCode, iCorrectionBatchID, "AccountMaster", "InterestIndPenal", (lngOldPenalInd), "Old Pnl Indicator: " & gStatisticsDescr(iEnumClass.spStatictics.PenalIntIndicator, lngOldPenalInd), Me.InterestIndPenal, "New Pnl Indicator : " & gStatisticsDescr(iEnumClass.spStatictics.PenalIntIndicator, Me.InterestIndPenal), Acno, 0, varCurrWD, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, ProcessModified, Nothing)
             End If
 
             If decOldCrInterestCurYear <> Me.CrInterest Then

@@ -1149,7 +1149,7 @@ Public Class bAccountOpening
             ' update mode the row from the last GetRecordByAuto is reused and overwritten in
             ' place. If that call found nothing, rsMain is an empty table and FillRS throws on
             ' Rows(0).
-            If rsMain Is Nothing OrElse UpdateMode = EnumClass.DataUpdateEnum.action_insert Then
+            If rsMain Is Nothing OrElse UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' The data layer is asked for record -1 only to get a table with the right
                 ' columns. This depends on -1 matching no record. If it matched, FillProperties

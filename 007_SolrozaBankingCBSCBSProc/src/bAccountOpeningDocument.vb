@@ -140,7 +140,7 @@ Public Class bAccountOpeningDocument
         Dim mResult As Boolean
         Try
             dData = New CBSData.dAccountOpeningDocument
-            If rsMain Is Nothing OrElse UpdateMode = DataUpdateEnum.updNewRecordMode Then
+            If rsMain Is Nothing OrElse UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 Me.GetRecordByAuto(-1)
                 rsMain.Rows.Add(rsMain.NewRow)

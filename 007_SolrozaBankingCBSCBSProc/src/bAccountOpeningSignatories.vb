@@ -237,7 +237,7 @@ Partial Public Class bAccountOpeningSignatories
         Dim mResult As Boolean
         Try
             dData = New CBSData.dAccountOpeningSignatories
-            If rsMain Is Nothing OrElse UpdateMode = DataUpdateEnum.updNewRecordMode Then
+            If rsMain Is Nothing OrElse UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' The -1, -1 lookup gives rsMain the table's columns, which FillRS writes by name.
                 ' The added row is only the one filled if this lookup returns no row, since FillRS

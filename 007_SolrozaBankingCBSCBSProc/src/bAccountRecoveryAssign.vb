@@ -209,7 +209,7 @@ Public Class bAccountRecoveryAssign
             ' An edit reuses the row from the last Get call, so a record must be loaded before
             ' editing. An insert, or a save with nothing loaded, builds a fresh single-row table
             ' instead.
-            If rsMain Is Nothing OrElse UpdateMode = EnumClass.DataUpdateEnum.InsertData Then
+            If rsMain Is Nothing OrElse UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' Loading Auto 0 is expected to return no rows but the table's columns. The row
                 ' added next then becomes the row 0 that FillRs writes.

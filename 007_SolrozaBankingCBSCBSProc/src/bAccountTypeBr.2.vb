@@ -4,7 +4,7 @@ Option Explicit On
 Imports System.Data.SqlClient
 Imports System.Web
 Imports iCBSData.iCBSData
-Imports iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 
 Partial Public Class bAccountTypeBr
 	Inherits BusinessCommon

@@ -3,7 +3,7 @@ Option Explicit On
 
 Imports Microsoft.VisualBasic
 Imports VB = Microsoft.VisualBasic
-Imports Solroza.Banking.CBS.CBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports Solroza.Banking.CBS.CBSData
 Imports System.Data.SqlClient
 Partial Public Class bAccountTypeBr
@@ -216,7 +216,7 @@ Partial Public Class bAccountTypeBr
             End If
             ' Called before FillRs, while the row still holds the stored values and not the edited
             ' ones.
-            If Me.AddEdit = Enums.EnumClass.AcAddEditEnum.Edit Then RecordChanges()
+            If Me.AddEdit = Enums.EnumClass.AcAddEditEnum.Modify Then RecordChanges()
             FillRs()
             InsertUpdateRecord = dataObj.InsertUpdateRecord(rsMain)
             ' Reloads the properties from the saved row. Any field that was mapped from 0 to NULL

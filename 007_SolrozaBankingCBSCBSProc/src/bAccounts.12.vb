@@ -132,7 +132,7 @@ Partial Public Class bAccounts
                             ' This is set before the insert, so menu rights below are keyed on
                             ' this id even when the insert fails.
                             lAuthorisedIBAcNo = .UserId 'Assign Authorised UserID
-                            lResult = .InsertUpdateRecord(DataUpdateEnum.dbLMAdd)
+                            lResult = .InsertUpdateRecord(DataUpdateEnum.Insert)
                             ' After the first successful insert, no more user rows are added.
                             ' Later accounts share that user id, so the lNumUserId increments only
                             ' matter while inserts keep failing.
@@ -172,9 +172,9 @@ Partial Public Class bAccounts
                             ' The GetRecord result above decides between updating and adding, so a
                             ' rights row is never added twice for the same user and account.
                             If iActiveStatus = True Then
-                                .InsertUpdateRecord(DataUpdateEnum.dbLMUpdate)
+                                .InsertUpdateRecord(DataUpdateEnum.Update)
                             Else
-                                .InsertUpdateRecord(DataUpdateEnum.dbLMAdd)
+                                .InsertUpdateRecord(DataUpdateEnum.Insert)
                             End If
                         End With
 
@@ -187,7 +187,7 @@ Partial Public Class bAccounts
                         With lIBTrnLmt
                             .UserId = lAuthorisedIBAcNo
                             .AcNo = lAcno
-                            .InsertUpdateRecord(DataUpdateEnum.dbLMAdd)
+                            .InsertUpdateRecord(DataUpdateEnum.Insert)
                         End With
 SkipIBTrnLmtRec:
                     Else
@@ -417,7 +417,7 @@ Err_Handler:
                     .OperatorID = pOpr
                     ' The same operator is recorded as entry operator and supervisor.
                     .Supervisor = pOpr
-                    .InsertUpdateRecord(DataUpdateEnum.dbLMAdd)
+                    .InsertUpdateRecord(DataUpdateEnum.Insert)
                 End With
             End If
         Catch ex As Exception

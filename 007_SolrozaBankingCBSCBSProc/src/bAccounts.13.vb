@@ -59,7 +59,7 @@ Partial Public Class bAccounts
                             .mvarLastCorrectionOpr = lngOprId
                             .mvarCustomerNumber = pNewCustNo
                             .mvarName = strNewCustName
-                            .AddEdit = AcAddEditEnum.AcAddEditModeEdit
+                            .AddEdit = AcAddEditEnum.Add
 
                             .blnRecordChanges = True
                             .intProcessToSave = AccountOpeningProcessEnum.AcOpProcessMultipleAcCustomerChange
@@ -69,7 +69,7 @@ Partial Public Class bAccounts
                             If intCount = 0 Then
                                 .iBatchID = GetCorrectionBatchID()
                             End If
-                            If .InsertUpdateRecord(DataUpdateEnum.UpdateData) Then
+                            If .InsertUpdateRecord(DataUpdateEnum.Update) Then
 
                                 blnUpdated = True
 
@@ -210,7 +210,7 @@ Partial Public Class bAccounts
 
             ' Only the general details and the statutory codes are flagged 1 for a new guarantee
             ' account. Every other opening process is flagged 2.
-            If pUpdateMode = DataUpdateEnum.InsertData Then
+            If pUpdateMode = DataUpdateEnum.Insert Then
                 GeneralDetProccess = 1
                 JointProcess = 2
                 NomineesProcess = 2
@@ -234,7 +234,7 @@ Partial Public Class bAccounts
 
                 ProcessOver = 1
 
-                If InsertUpdateRecord(DataUpdateEnum.InsertData) Then
+                If InsertUpdateRecord(DataUpdateEnum.Insert) Then
 
                     blnUpdated = True
 
@@ -242,7 +242,7 @@ Partial Public Class bAccounts
                         With BGLimitObj
 
                             .IsEntryFromNewAcOpen = True
-                            If .InsertUpdateRecord(DataUpdateEnum.InsertData) Then
+                            If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                 ' The customer's used amount is not updated when IMFCode is 2 and
                                 ' the bank nature is IMF.
                                 If Not (IMFCode = 2 AndAlso GetBankNature() = BankNatureEnum.BankNatureIMF) Then
@@ -265,8 +265,8 @@ Partial Public Class bAccounts
                     blnUpdated = False
                     ErrorStr = GetBusinessMessage(BusinessResource.AccountResource, "Msg0110") & "|"
                 End If
-            ElseIf pUpdateMode = DataUpdateEnum.UpdateData Then
-                If InsertUpdateRecord(DataUpdateEnum.UpdateData) Then
+            ElseIf pUpdateMode = DataUpdateEnum.Update Then
+                If InsertUpdateRecord(DataUpdateEnum.Update) Then
                     blnUpdated = True
 
                     If BGLimitObj IsNot Nothing Then
@@ -282,7 +282,7 @@ Partial Public Class bAccounts
 
                             ' The stored limit was read before this save. Saving first would make
                             ' the old and new figures the same.
-                            If .InsertUpdateRecord(DataUpdateEnum.UpdateData) Then
+                            If .InsertUpdateRecord(DataUpdateEnum.Update) Then
                                 If Not (IMFCode = 2 AndAlso GetBankNature() = BankNatureEnum.BankNatureIMF) Then
                                     objCustShareMst = New dCustomerSecurityMaster
                                     objCustShareMst.UpdateUsedAmtForCustNo(CustomerNumber, decUsedLimit, False)

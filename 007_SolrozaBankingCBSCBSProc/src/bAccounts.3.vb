@@ -3,7 +3,7 @@ Option Strict On
 
 Imports System.Math
 Imports Solroza.Banking.CBS.CBSData
-Imports Solroza.Banking.CBS.CBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports Solroza.Banking.CBS.Enums
 Imports Solroza.Banking.CBS.CBSBusiness.BusinessCommon
 Imports Solroza.Banking.CBS.CBSBusiness.BusinessEnum
@@ -468,11 +468,11 @@ TerminateScript:
         Try
             intProcessToSave = AccountOpeningProcess.DailyDeposit
 
-            If iMode = EnumClass.AcAddEditEnum.bAdd Then 'add
+            If iMode = EnumClass.AcAddEditEnum.Add Then 'add
 
                 ' In add mode only the deposit row is new. The account row already exists, so
                 ' AddEdit is switched to edit before the Accounts update below.
-                AddEdit = EnumClass.AcAddEditEnum.bEdit
+                AddEdit = EnumClass.AcAddEditEnum.Modify
 
                 ' DailyDepositProcess is marked entered only while opening is in progress, so the
                 ' update below stores it.
@@ -488,17 +488,17 @@ TerminateScript:
 
                 ' A daily-deposit account is saved with the fixed deposit number 1.
                 DepositMaster.DepositNumber = 1
-                SaveDailyDepositEntry = DepositMaster.InsertUpdateRecord(EnumClass.DataUpdateEnum.bAdd)
+                SaveDailyDepositEntry = DepositMaster.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
 
             Else ' if mode is edit
 
                 AddEdit = (iMode)
                 If mvarProcessOver = EnumProcessOver.ProcessOver_No Then DailyDepositProcess = EnumDailyDeposit.DailyDeposit_Entered
-                SaveDailyDepositEntry = DepositMaster.InsertUpdateRecord(EnumClass.DataUpdateEnum.bEdit)
+                SaveDailyDepositEntry = DepositMaster.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
 
             End If
             ' This update carries the DailyDepositProcess flag set above into the Accounts table.
-            SaveDailyDepositEntry = InsertUpdateRecord(EnumClass.DataUpdateEnum.bEdit) 'Insert in Accounts table also
+            SaveDailyDepositEntry = InsertUpdateRecord(EnumClass.DataUpdateEnum.Update) 'Insert in Accounts table also
 
             ' The screen advances only after a successful save while opening is in progress.
             ' LastProcess records the screen just saved.

@@ -47,9 +47,9 @@ Partial Public Class bAccounts
             Dim bIsEdit As Boolean = False
             ' Add mode computes the base type from the account type and currency. In the other
             ' branch wbaseType is never assigned and stays 0.
-            If iMode = AcAddEditEnum.Add_Renamed Then
+            If iMode = AcAddEditEnum.Add Then
                 wbaseType = gBaseTypeByAcType(mvarAcType, mvarCurrencyCode)
-                AddEdit = AcAddEditEnum.Add_Renamed
+                AddEdit = AcAddEditEnum.Add
                 'Both Joint and Intro check should not present
 
                 'Don't let the Add mode
@@ -78,7 +78,7 @@ Partial Public Class bAccounts
                 End If
                 ' The only insert of the account row. Every later stage updates this row with
                 ' UpdateRec.
-                SaveGeneralDetails = InsertUpdateRecord(EnumClass.DataUpdateEnum.InsertRec)
+                SaveGeneralDetails = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                 If blnByMobile Then
                     Dim objdAccounts As New Solroza.Banking.CBS.CBSData.dAccounts
                     ' Mobile-app tracking is recorded only for Add mode and only after the
@@ -95,7 +95,7 @@ Partial Public Class bAccounts
                 If mvarProcessOver = 0 Then
                     mvarGeneralDetProccess = 1
                     'Both Joint and Intro check should not present
-                    If GetBankNature() = Solroza.Banking.CBS.Enums.BankNature.Hospitals OrElse GetBankNature() = Solroza.Banking.CBS.Enums.BankNature.HOUSING_FINANCE_COMPANY OrElse GetBankNature() = Solroza.Banking.CBS.Enums.BankNature.RD_MUTUAL_BENEFIT_FUND OrElse GetBankNature() = Solroza.Banking.CBS.Enums.BankNature.MELRETEC_STATE_COOPERATIVE_BANK_LTD Then
+                    If GetBankNature() = Solroza.Banking.CBS.Enums.EnumClass.BankNature.Hospitals OrElse GetBankNature() = Solroza.Banking.CBS.Enums.EnumClass.BankNature.HOUSING_FINANCE_COMPANY OrElse GetBankNature() = Solroza.Banking.CBS.Enums.EnumClass.BankNature.RD_MUTUAL_BENEFIT_FUND OrElse GetBankNature() = Solroza.Banking.CBS.Enums.EnumClass.BankNature.MELRETEC_STATE_COOPERATIVE_BANK_LTD Then
                         ' wbaseType is still 0 on this path, so the first branch always runs
                         ' here.
                         If wbaseType <> 11 Then
@@ -142,27 +142,27 @@ Partial Public Class bAccounts
                     ' The same change-history object is passed to each sub-record, so their
                     ' changes are logged together.
                     AccountMaster.objHist = objHist
-                    SaveGeneralDetails = AccountMaster.InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateRec)
+                    SaveGeneralDetails = AccountMaster.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                     If AccountMaster.bDataChanged = True Then
                         bDataChanged = True
                     End If
                     StatisticsCodes.objHist = objHist
-                    SaveGeneralDetails = StatisticsCodes.InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateRec)
+                    SaveGeneralDetails = StatisticsCodes.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                     If StatisticsCodes.bDataChanged = True Then
                         bDataChanged = True
                     End If
                 End If
 
-                SaveGeneralDetails = InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateRec)
+                SaveGeneralDetails = InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
 
             End If
 
             ' Add mode always qualifies for screen advancing. Modify mode qualifies only
             ' through the condition below.
-            Dim bitReopen As Boolean = (iMode = AcAddEditEnum.Add_Renamed)
+            Dim bitReopen As Boolean = (iMode = AcAddEditEnum.Add)
 
             Dim lExecutionFlow As Integer
-            If GetBankNature() = Solroza.Banking.CBS.Enums.BankNature.Hospitals OrElse GetBankNature() = Solroza.Banking.CBS.Enums.BankNature.HOUSING_FINANCE_COMPANY OrElse GetBankNature() = Solroza.Banking.CBS.Enums.BankNature.RD_MUTUAL_BENEFIT_FUND OrElse GetBankNature() = Solroza.Banking.CBS.Enums.BankNature.MELRETEC_STATE_COOPERATIVE_BANK_LTD Then
+            If GetBankNature() = Solroza.Banking.CBS.Enums.EnumClass.BankNature.Hospitals OrElse GetBankNature() = Solroza.Banking.CBS.Enums.EnumClass.BankNature.HOUSING_FINANCE_COMPANY OrElse GetBankNature() = Solroza.Banking.CBS.Enums.EnumClass.BankNature.RD_MUTUAL_BENEFIT_FUND OrElse GetBankNature() = Solroza.Banking.CBS.Enums.EnumClass.BankNature.MELRETEC_STATE_COOPERATIVE_BANK_LTD Then
                 lExecutionFlow = 1
             Else
                 lExecutionFlow = 0
@@ -250,7 +250,7 @@ NotEligibleForAOS:
             JointNames.dblAcNo = AcNo
             'General Details process was set to 1 This time beCause
             'Joint question was asked in this screen only But in case of modifiCation process
-            If iMode = AcAddEditEnum.Add_Renamed Then
+            If iMode = AcAddEditEnum.Add Then
                 ' In Add mode the joint stage is marked 1 here, because the joint question was
                 ' answered on the first screen.
                 JointProcess = 1
@@ -268,7 +268,7 @@ NotEligibleForAOS:
 
             SaveJointNames = JointNames.Save(iMode)
             If SaveJointNames = True Then
-                SaveJointNames = InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateRec)
+                SaveJointNames = InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
             Else
                 ' Entries are appended with a "|" separator, so errors from several stages
                 ' build up in ErrorStr.
@@ -332,7 +332,7 @@ NotEligibleForAOS:
             'Assign the account number
             Nominees.dblAcNo = AcNo
 
-            If iMode = AcAddEditEnum.Add_Renamed Then NomineesProcess = 1
+            If iMode = AcAddEditEnum.Add Then NomineesProcess = 1
             If ProcessOver = 1 Then
                 AddEdit = AcAddEditEnum.Modify
                 Nominees.RecordChanges = True
@@ -346,7 +346,7 @@ NotEligibleForAOS:
             SaveNominees = Nominees.Save(iMode)
             If SaveNominees = True Then
                 'Update until process is not over
-                SaveNominees = InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateRec)
+                SaveNominees = InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
             Else
                 ' Appended without a "|" separator, unlike the joint-holder errors.
                 ErrorStr = ErrorStr & Nominees.strError
@@ -384,7 +384,7 @@ NotEligibleForAOS:
             Signatories.dblAcNo = AcNo
             'General Details process was set to 1 This time beCause
             'Joint question was asked in this screen only But in case of modifiCation process
-            If iMode = AcAddEditEnum.Add_Renamed Then SignatoriesProcess = 1
+            If iMode = AcAddEditEnum.Add Then SignatoriesProcess = 1
 
             If objHist Is Nothing Then
                 objHist = New bChangeHistory
@@ -408,11 +408,11 @@ NotEligibleForAOS:
                 ' In Add mode the master record is updated only when a memo was entered. In
                 ' Modify mode it is always updated. Either result is then replaced by the
                 ' collection save below.
-                If Not AccountMaster.SignatoriesMemo = "" And iMode = AcAddEditEnum.Add_Renamed Then
-                    SaveSignatories = AccountMaster.InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateRec)
+                If Not AccountMaster.SignatoriesMemo = "" And iMode = AcAddEditEnum.Add Then
+                    SaveSignatories = AccountMaster.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                 End If
                 If iMode = AcAddEditEnum.Modify Then
-                    SaveSignatories = AccountMaster.InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateRec)
+                    SaveSignatories = AccountMaster.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                 End If
             End If
 
@@ -436,7 +436,7 @@ NotEligibleForAOS:
             'Collection save function is called which itself calls the insert function
             SaveSignatories = Signatories.Save(iMode, mIsDelExisting)
             If SaveSignatories = True Then
-                SaveSignatories = InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateRec)
+                SaveSignatories = InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
             Else
                 ErrorStr = ErrorStr & Signatories.strError
             End If
@@ -475,7 +475,7 @@ NotEligibleForAOS:
             PowerOfAttorney.dblAcNo = AcNo
             'General Details process was set to 1 This time beCause
             'Joint question was asked in this screen only But in case of modifiCation process
-            If iMode = AcAddEditEnum.Add_Renamed Then PowerofAttProcess = 1
+            If iMode = AcAddEditEnum.Add Then PowerofAttProcess = 1
 
             'Process in case PowerOfAttorney part is already over and record is being updated
             If ProcessOver = 1 Then
@@ -496,7 +496,7 @@ NotEligibleForAOS:
             'Collection save function is called which itself calls the insert function
             SavePowerofAttorney = PowerOfAttorney.Save(iMode, mIsDelExisting)
             If SavePowerofAttorney = True Then
-                SavePowerofAttorney = InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateRec)
+                SavePowerofAttorney = InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
             Else
                 ErrorStr = ErrorStr & PowerOfAttorney.strError
             End If
@@ -545,9 +545,9 @@ NotEligibleForAOS:
             intProcessToSave = AccountOpeningProcessEnum.StatisticsCodes
 
             'Assign the process as being processed
-            If iMode = AcAddEditEnum.Add_Renamed Then
+            If iMode = AcAddEditEnum.Add Then
                 StatCodesProcess = 1
-                SaveStatCodes = StatisticsCodes.InsertUpdateRecord(EnumClass.DataUpdateEnum.InsertRec)
+                SaveStatCodes = StatisticsCodes.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
             Else
                 'process is already over and record is being updated
                 AddEdit = AcAddEditEnum.Modify
@@ -564,7 +564,7 @@ NotEligibleForAOS:
                     StatisticsCodes.lngUserID = LastCorrectionOpr
                 End If
 
-                SaveStatCodes = StatisticsCodes.InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateRec)
+                SaveStatCodes = StatisticsCodes.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                 ' Only assigned in this branch. It stays False in Add mode, where it is not
                 ' used.
                 blnDataChanged = StatisticsCodes.bDataChanged
@@ -574,10 +574,10 @@ NotEligibleForAOS:
             ' screens, apart from the codes' own update above.
             If iMode = AcAddEditEnum.Modify Then
                 If blnDataChanged = True Or ProcessOver = 0 Then
-                    SaveStatCodes = InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateRec)
+                    SaveStatCodes = InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                 End If
-            ElseIf iMode = AcAddEditEnum.Add_Renamed Then
-                SaveStatCodes = InsertUpdateRecord(EnumClass.DataUpdateEnum.InsertRec)
+            ElseIf iMode = AcAddEditEnum.Add Then
+                SaveStatCodes = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
             End If
 
             'When this is the first process which is getting passed
@@ -610,7 +610,7 @@ NotEligibleForAOS:
 
             intProcessToSave = AccountOpeningProcessEnum.SuretyNames
             SuretyAccounts.dblAcNo = AcNo
-            If iMode = AcAddEditEnum.Add_Renamed Then
+            If iMode = AcAddEditEnum.Add Then
                 SuretyProcess = 1
             End If
             If iMode = AcAddEditEnum.Modify Then
@@ -624,7 +624,7 @@ NotEligibleForAOS:
             End If
             SaveSuretyNames = SuretyAccounts.Save(iMode)
             If SaveSuretyNames = True Then
-                SaveSuretyNames = InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateRec)
+                SaveSuretyNames = InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
             Else
                 SaveSuretyNames = False
                 ' Replaces ErrorStr instead of appending to it, so earlier messages are lost
@@ -672,7 +672,7 @@ NotEligibleForAOS:
 
             intProcessToSave = AccountOpeningProcessEnum.SuretyNames
             LoanReference.dblAcno = AcNo
-            If iMode = AcAddEditEnum.Add_Renamed Then
+            If iMode = AcAddEditEnum.Add Then
                 SuretyProcess = 1
             End If
             If iMode = AcAddEditEnum.Modify Then
@@ -684,7 +684,7 @@ NotEligibleForAOS:
             End If
             SaveLoanRefNames = LoanReference.Save(iMode)
             If SaveLoanRefNames = True Then
-                SaveLoanRefNames = InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateRec)
+                SaveLoanRefNames = InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
             Else
                 SaveLoanRefNames = False
                 ErrorStr = SuretyAccounts.ErrorStr
@@ -892,14 +892,14 @@ NotEligibleForAOS:
 
             ' In Add mode AddEdit is set to Modify rather than Add, because the account row
             ' already exists by this stage.
-            If iMode = AcAddEditEnum.Add_Renamed Then
+            If iMode = AcAddEditEnum.Add Then
                 LimitSecProcess = 1
                 AddEdit = AcAddEditEnum.Modify
             Else
                 AddEdit = iMode
             End If
 
-            blnSaved = InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateRec)
+            blnSaved = InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
 
             Exit Function
         Catch objExp As Exception

@@ -27,7 +27,7 @@ Partial Public Class bAccounts
         Dim blnUpdationOK As Boolean
         Try
             intProcessToSave = Enums.EnumClass.AccountOpeningProcessEnum.PenalIntCalculation
-            AddEdit = Enums.EnumClass.AcAddEditEnum.Modification
+            AddEdit = Enums.EnumClass.AcAddEditEnum.Modify
             ' ProcessOver = 0 means the account-opening steps are still in progress. Once they are
             ' over, the save is treated as a modification stamped with the last correction
             ' operator.
@@ -35,14 +35,14 @@ Partial Public Class bAccounts
                 PenalIntCalcProcess = 1
             End If
             If ProcessOver = 1 Then
-                AccountMaster.AddEdit = Enums.EnumClass.AcAddEditEnum.Modification
-                AddEdit = Enums.EnumClass.AcAddEditEnum.Modification
+                AccountMaster.AddEdit = Enums.EnumClass.AcAddEditEnum.Modify
+                AddEdit = Enums.EnumClass.AcAddEditEnum.Modify
                 AccountMaster.lngUserID = LastCorrectionOpr
             End If
             ' The account master is told which opening step changed it before it is saved.
             AccountMaster.ProcessModified = Enums.EnumClass.AccountOpeningProcessEnum.PenalIntCalculation
-            blnUpdationOK = AccountMaster.InsertUpdateRecord(EnumClass.DataUpdateEnum.Edit)
-            blnUpdationOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Edit)
+            blnUpdationOK = AccountMaster.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
+            blnUpdationOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
 
             If blnUpdationOK Then SavePenalIntCalcuation = True
 
@@ -93,7 +93,7 @@ Partial Public Class bAccounts
                     ' IsForDateChange is set before the save so the rate record goes through the
                     ' date-change path rather than a normal edit.
                     .IsForDateChange = True
-                    blnUpdationOK = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Edit)
+                    blnUpdationOK = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                 End With
 
             End If
@@ -112,14 +112,14 @@ Partial Public Class bAccounts
                 Or Me.BaseType = EnumClass.CustomerTypesEnum.PersonsGroup Then
 
                 intProcessToSave = Enums.EnumClass.AccountOpeningProcessEnum.TDLinking
-                AddEdit = EnumClass.AcAddEditEnum.Modification
+                AddEdit = EnumClass.AcAddEditEnum.Modify
 
                 With Me.TDLink
                     ' Account and branch are copied from this object so the link is always written
                     ' against the current account.
                     .Acno = mvarAcNo
                     .BranchCode = mvarBranchCode
-                    If iMode = EnumClass.AcAddEditEnum.Creation Then
+                    If iMode = EnumClass.AcAddEditEnum.Add Then
                         TDLinkProcess = 1
                         ' On creation, a zero link account means no link was chosen, so no link
                         ' row is inserted. History is noted on creation only when opening is
@@ -129,16 +129,16 @@ Partial Public Class bAccounts
                                 .HistoryNotingReqd = True
                                 .CorrectionOpr = LastCorrectionOpr
                             End If
-                            SaveTDLinkDetails = .InsertUpdateRecord(EnumClass.DataUpdateEnum.InsertOnly)
+                            SaveTDLinkDetails = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                         End If
                     Else
                         .HistoryNotingReqd = True
                         .CorrectionOpr = LastCorrectionOpr
-                        SaveTDLinkDetails = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Edit)
+                        SaveTDLinkDetails = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                     End If
                 End With
 
-                SaveTDLinkDetails = InsertUpdateRecord(EnumClass.DataUpdateEnum.Edit)
+                SaveTDLinkDetails = InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
             End If
             If SaveTDLinkDetails And Me.ProcessOver = 0 Then
                 Me.LastProcess = Me.CurrentProcess
@@ -153,11 +153,11 @@ Partial Public Class bAccounts
 
     Public Function SaveNPADetails(ByVal iMode As EnumClass.AcAddEditEnum) As Boolean
         Try
-            AddEdit = EnumClass.AcAddEditEnum.Modification
+            AddEdit = EnumClass.AcAddEditEnum.Modify
             ' The account master is saved before the account record. Unlike the other save steps,
             ' this one never advances the screen sequence.
-            SaveNPADetails = Me.AccountMaster.InsertUpdateRecord(EnumClass.DataUpdateEnum.Edit)
-            SaveNPADetails = Me.InsertUpdateRecord(EnumClass.DataUpdateEnum.Edit)
+            SaveNPADetails = Me.AccountMaster.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
+            SaveNPADetails = Me.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
             Return SaveNPADetails
         Catch ex As Exception
             Throw VSTLError(ex, "SaveNPADetails", gModuleName)

@@ -45,7 +45,7 @@ Partial Public Class bAccounts
     Private mvarSupervisor As Integer
     Private mvarAuthorised As Short
     Private mvarClosingDate As Object
-    Private mvarStatementInd As EnumClass.eStmtFormat
+    Private mvarStatementInd As bAccountType.eStmtFormat
     Private mvarIsInActive As Short
     Private mvarInActiveDate As Object
     Private mvarInActiveUptoDate As Object
@@ -385,11 +385,11 @@ Partial Public Class bAccounts
         End Set
     End Property
 
-    Public Property StatementFrequency() As EnumClass.eStmtFreq
+    Public Property StatementFrequency() As bAccountType.eStmtFreq
         Get
             StatementFrequency = mvarStatementFrequency
         End Get
-        Set(ByVal Value As EnumClass.eStmtFreq)
+        Set(ByVal Value As bAccountType.eStmtFreq)
             mvarStatementFrequency = Value
         End Set
     End Property
@@ -448,11 +448,11 @@ Partial Public Class bAccounts
         End Set
     End Property
 
-    Public Property StatementInd() As EnumClass.eStmtFormat
+    Public Property StatementInd() As bAccountType.eStmtFormat
         Get
             StatementInd = mvarStatementInd
         End Get
-        Set(ByVal Value As EnumClass.eStmtFormat)
+        Set(ByVal Value As bAccountType.eStmtFormat)
             mvarStatementInd = Value
         End Set
     End Property

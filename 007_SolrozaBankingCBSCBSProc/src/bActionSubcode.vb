@@ -143,7 +143,7 @@ Public Class bActionSubcode
 
 
             ' In update mode no row is added, and FillRs edits the loaded row in place.
-            If UpdateMode = DataUpdateEnum.NewRecord Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 objNewRow = rsMain.NewRow
                 rsMain.Rows.Add(objNewRow)
             Else

@@ -202,7 +202,7 @@ Public Class bAgentAccountMapping
 			' data layer returns. An empty row is then added so FillRs has a row 0 to write to. In
 			' other modes the row loaded by an earlier GetRecord call is saved, so that call must
 			' come first.
-			If UpdateMode = Enums.EnumClass.DataUpdateEnum.AddMode Then
+			If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
 				rsMain = New DataTable
 				GetRecord(0, 0)
 				dr = rsMain.NewRow

@@ -179,7 +179,7 @@ Public Class bAlertMaster : Inherits BusinessCommon
             If rsMain Is Nothing Then
                 rsMain = New DataTable
             End If
-            If UpdateMode = DataUpdateEnum.enuInsertMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' FillRs fills row 0, so the row added below is the one saved only when the lookup
                 ' for key 0 returns no rows.
                 Call GetRecord(0)
@@ -187,7 +187,7 @@ Public Class bAlertMaster : Inherits BusinessCommon
                 pRowsNew = rsMain.NewRow
                 rsMain.Rows.Add(pRowsNew)
             End If
-            If UpdateMode = DataUpdateEnum.enuUpdateMode Then
+            If UpdateMode = DataUpdateEnum.Update Then
                 ' Must run before FillRs, while row 0 still holds the stored values.
                 RecordChanges()
             End If
@@ -196,7 +196,7 @@ Public Class bAlertMaster : Inherits BusinessCommon
             ' Reread from the row after saving so Auto holds whatever the data layer wrote back.
             ' The insert history entry below uses that value.
             FillProperties()
-            If UpdateMode = DataUpdateEnum.enuInsertMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ADDChangeHistory(9999, "AlertMaster", "Auto", Auto, "New Alert " & Auto, Auto, 0, opr, opr, 1, EntryNode, Auto, 0, Nothing, EntryNode, 0)
             End If
             pdAlertMaster = Nothing

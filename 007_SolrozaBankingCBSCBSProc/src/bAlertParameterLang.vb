@@ -92,7 +92,7 @@ Public Class bAlertParameterLang
 
             Dim dr As DataRow
 
-            If UpdateMode = EnumClass.DataUpdateEnum.Add Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 dr = rsMain.NewRow()
                 rsMain.Rows.Add(dr)
             End If
@@ -126,7 +126,7 @@ Public Class bAlertParameterLang
             End If
             'Add History
 
-            If UpdateMode = EnumClass.DataUpdateEnum.Add Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ADDChangeHistory(9999, "AlertParameterLang", "Code", CStr(Code), String.Concat("New Code ", CStr(Code)), Code, 0, CorrectedOpr, CorrectedOpr, 1, CType(CorrectedNode, Short), Code, 0.0#, Nothing, Nothing, 0)
             End If
             InsertUpdateRecord = r

@@ -338,7 +338,7 @@ Public Class bAlerts
         Dim vResult As Boolean
         Dim objAlerts As CBSData.dAlerts
         Try
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Add Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' Concatenating with "" turns Nothing into a string first. Val reads leading
                 ' digits only, so "", "0" and text with no leading digits give 0 and switch off
                 ' the SMS alert.
@@ -371,7 +371,7 @@ Public Class bAlerts
 
             ' Add leaves exactly one new row, so the data layer sees an insert. Any previously
             ' loaded row is dropped with nothing pending for it.
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Add Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain.Rows.Clear()
                 rsMain.AcceptChanges()
                 rsMain.Rows.Add(rsMain.NewRow)

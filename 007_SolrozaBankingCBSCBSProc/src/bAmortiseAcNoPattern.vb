@@ -224,7 +224,7 @@ Public Class bAmortiseAcNoPattern
                 rsMain = New DataTable
                 Call GetRecord(0)
             End If
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.InsertData Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 objRow = rsMain.NewRow()
                 rsMain.Rows.Add(objRow)
             End If

@@ -411,7 +411,7 @@ Public Class bAuctionMst
             ' new record. FillRs always writes Rows(0), so this path relies on the lookup for
             ' code 0 returning no rows. The added row then becomes Rows(0) and receives the
             ' values.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Add Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 GetRecord(0, 0)
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)

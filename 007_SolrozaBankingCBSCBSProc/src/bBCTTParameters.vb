@@ -189,7 +189,7 @@ Public Class bBCTTParameters
                 ' needs that table to have a row 0, or FillRs fails.
                 GetRecord(0)
             End If
-            If UpdateMode = DataUpdateEnum.InsertAll Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' FillRs writes only to row 0.
                 Dim row As DataRow = rsMain.NewRow()
                 rsMain.Rows.Add(row)

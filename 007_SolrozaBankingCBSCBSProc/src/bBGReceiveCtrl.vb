@@ -121,7 +121,7 @@ Public Class bBGReceiveCtrl
 
                 GetRecord()
             End If
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.InsertMode Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain.Rows.Add(rsMain.NewRow())
             End If
 

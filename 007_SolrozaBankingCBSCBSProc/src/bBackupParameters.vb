@@ -253,7 +253,7 @@ Public Class bBackupParameters
 
             ' In Add mode the new row is filled by FillRs only when it lands at index 0, so
             ' this mode expects a table with no rows yet.
-            If UpdateMode = DataUpdateEnum.DataEntry_Add Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 rsMain.Rows.Add(rsMain.NewRow())
             Else
                 ' This must run before FillRs. RecordChanges takes the old values from

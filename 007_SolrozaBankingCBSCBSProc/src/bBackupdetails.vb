@@ -167,7 +167,7 @@ Public Class bBackUpDetails
             If rsMain Is Nothing Then
                 rsMain = New DataTable
             End If
-            If UpdateMode = DataUpdateEnum.Create_Record Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' Reloads rsMain from the data layer before the new row is appended. FillRs then
                 ' writes row 0 of that table.
                 GetRecord(0)

@@ -136,7 +136,7 @@ Public Class bBalCheck
                             Else
                                 .ClearBalance = TotalCredits - TotalDebits - .PendingClg
                             End If
-                            .InsertUpdateRecord(Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.ModifyRecord)
+                            .InsertUpdateRecord(Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.Update)
                         End With
                     ElseIf objAccts.BaseType > 1 And objAccts.BaseType < 6 Then
                         With objAccts.AccountMaster
@@ -149,7 +149,7 @@ Public Class bBalCheck
                                 Else
                                     .ClearBalance = TotalCredits - TotalDebits - .PendingClg
                                 End If
-                                .InsertUpdateRecord(Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.ModifyRecord)
+                                .InsertUpdateRecord(Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.Update)
                             Else
                                 If bResult Then
                                     dOpeningBalance = IIf(IsDBNull(rsMain.Rows(0)("OpeningBalance")), 0, rsMain.Rows(0)("OpeningBalance"))
@@ -159,7 +159,7 @@ Public Class bBalCheck
                                 Else
                                     .ClearBalance = TotalCredits - TotalDebits - .PendingClg - .AccumulatedInt - .PenalAccumulatedInt
                                 End If
-                                .InsertUpdateRecord(Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.ModifyRecord)
+                                .InsertUpdateRecord(Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.Update)
                             End If
                         End With
                     ElseIf objAccts.BaseType = 6 Then

@@ -205,13 +205,13 @@ Public Class bBalanceSheetGroupMst
             End If
 
 
-            If UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.AddNewMode Then
+            If UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.Insert Then
                 Dim dRow As DataRow
                 dRow = rsMain.NewRow
                 rsMain.Rows.Add(dRow)
             End If
 
-            If UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.EditMode Then
+            If UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.Update Then
                 ' This must run before FillRs. RecordChanges compares the row, which still holds
                 ' the stored values, with the new property values. After FillRs the two would
                 ' match and no change would be logged.
@@ -225,7 +225,7 @@ Public Class bBalanceSheetGroupMst
             ' values the row holds at that point, not the ones set before the save.
             Call FillProperties()
 
-            If UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.AddNewMode Then
+            If UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.Insert Then
                 If CorrectedBranchCode = 0 Then
                     CorrectedBranchCode = 9999
                 End If

@@ -128,7 +128,7 @@ Public Class bBalanceSheetHeadEntry
                 Call GetRecord(Me.Code)
             End If
 
-            If UpdateMode = DataUpdateEnum.NewRecord Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 Dim dr As DataRow
                 dr = rsMain.NewRow()
                 rsMain.Rows.Add(dr)

@@ -191,14 +191,14 @@ Public Class bBalanceSheetSubGroupMst
                 rsMain = New DataTable
                 GetRecord(GroupID, SubGroupCode)
             End If
-            If UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.NewRecord Then
+            If UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.Insert Then
                 DR = rsMain.NewRow
                 rsMain.Rows.Add(DR)
             End If
 
             ' Must run before FillRs, because it compares the row's old values with the
             ' properties. After FillRs both sides would match and nothing would be logged.
-            If UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.ModifyRecord Then RecordChanges()
+            If UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.Update Then RecordChanges()
 
             FillRs()
 
@@ -206,7 +206,7 @@ Public Class bBalanceSheetSubGroupMst
             ' Reloads from the saved row, so the Auto used for the history entry below is the one
             ' in the row after saving.
             FillProperties()
-            If UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.NewRecord Then
+            If UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' An unset branch code becomes 9999. The public field keeps that value for later
                 ' calls.
                 If CorrectedBranchCode = 0 Then CorrectedBranchCode = 9999

@@ -186,7 +186,7 @@ Public Class bBalances
             End If
             ' FillRs always writes into Rows(0). The row added here is the one filled only when
             ' the table was empty beforehand.
-            If UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.AddNewMode Then
+            If UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.Insert Then
                 Dim drow As DataRow = rsMain.NewRow
                 rsMain.Rows.Add(drow)
             End If

@@ -770,7 +770,7 @@ Public Class bBankCreditLine
             ' holds the values as loaded, against the properties. Once FillRs copies the
             ' properties into the row, every field would compare equal and nothing would be
             ' logged.
-            If AddEdit = AcAddEditEnum.Edit Then
+            If AddEdit = AcAddEditEnum.Modify Then
                 RecordChanges()
                 ' An edited line is reset to Authorised 0 and stamped with the working date.
                 Authorised = 0
@@ -978,127 +978,127 @@ Public Class bBankCreditLine
                 ' holds for null, so null versus 0 is not logged as a change. The description
                 ' lookup is made for both the old and the new code.
                 If Val(.Item("Purpose1From").ToString()) <> Purpose1From Then
-                    OldValString = "Old Purpose1From Descr:" & Val(.Item("Purpose1From").ToString()) & "-" & gStatisticsDescr(spStatictics.CreditFacilitiesPurpose, Val(.Item("Purpose1From").ToString()))
-                    ValString = "New Purpose1From Descr:" & Purpose1From & "-" & gStatisticsDescr(spStatictics.CreditFacilitiesPurpose, Purpose1From)
+                    OldValString = "Old Purpose1From Descr:" & Val(.Item("Purpose1From").ToString()) & "-" & gStatisticsDescr(iEnumClass.spStatictics.CreditFacilitiesPurpose, Val(.Item("Purpose1From").ToString()))
+                    ValString = "New Purpose1From Descr:" & Purpose1From & "-" & gStatisticsDescr(iEnumClass.spStatictics.CreditFacilitiesPurpose, Purpose1From)
                     mybChangeHistory.AddChanges(BranchID, iCorrectionBatchID, "BankCreditLine", "Purpose1From", Val(.Item("Purpose1From").ToString()), _
                     OldValString, Purpose1From, ValString, Auto, 0, dtWorkingDate, CorrectionOpr, 0, 0, 0, DBNull.Value, Auto, 0, Nothing, Nothing)
                 End If
 
                 If Val(.Item("Purpose1To").ToString()) <> Purpose1To Then
-                    OldValString = "Old Purpose1To Descr:" & Val(.Item("Purpose1To").ToString()) & "-" & gStatisticsDescr(spStatictics.CreditFacilitiesPurpose, Val(.Item("Purpose1To").ToString()))
-                    ValString = "New Purpose1To Descr:" & Purpose1To & "-" & gStatisticsDescr(spStatictics.CreditFacilitiesPurpose, Purpose1To)
+                    OldValString = "Old Purpose1To Descr:" & Val(.Item("Purpose1To").ToString()) & "-" & gStatisticsDescr(iEnumClass.spStatictics.CreditFacilitiesPurpose, Val(.Item("Purpose1To").ToString()))
+                    ValString = "New Purpose1To Descr:" & Purpose1To & "-" & gStatisticsDescr(iEnumClass.spStatictics.CreditFacilitiesPurpose, Purpose1To)
                     mybChangeHistory.AddChanges(BranchID, iCorrectionBatchID, "BankCreditLine", "Purpose1To", Val(.Item("Purpose1To").ToString()), _
                     OldValString, Purpose1To, ValString, Auto, 0, dtWorkingDate, CorrectionOpr, 0, 0, 0, DBNull.Value, Auto, 0, Nothing, Nothing)
                 End If
 
                 If Val(.Item("Purpose2From").ToString()) <> Purpose2From Then
-                    OldValString = "Old Purpose2From Descr:" & Val(.Item("Purpose2From").ToString()) & "-" & gStatisticsDescr(spStatictics.CreditFacilitiesPurpose, Val(.Item("Purpose2From").ToString()))
-                    ValString = "New Purpose2From Descr:" & Purpose2From & "-" & gStatisticsDescr(spStatictics.CreditFacilitiesPurpose, Purpose2From)
+                    OldValString = "Old Purpose2From Descr:" & Val(.Item("Purpose2From").ToString()) & "-" & gStatisticsDescr(iEnumClass.spStatictics.CreditFacilitiesPurpose, Val(.Item("Purpose2From").ToString()))
+                    ValString = "New Purpose2From Descr:" & Purpose2From & "-" & gStatisticsDescr(iEnumClass.spStatictics.CreditFacilitiesPurpose, Purpose2From)
                     mybChangeHistory.AddChanges(BranchID, iCorrectionBatchID, "BankCreditLine", "Purpose2From", Val(.Item("Purpose2From").ToString()), _
                     OldValString, Purpose2From, ValString, Auto, 0, dtWorkingDate, CorrectionOpr, 0, 0, 0, DBNull.Value, Auto, 0, Nothing, Nothing)
                 End If
 
                 If Val(.Item("Purpose2To").ToString()) <> Purpose2To Then
-                    OldValString = "Old Purpose2To Descr:" & Val(.Item("Purpose2To").ToString()) & "-" & gStatisticsDescr(spStatictics.CreditFacilitiesPurpose, Val(.Item("Purpose2To").ToString()))
-                    ValString = "New Purpose2To Descr:" & Purpose2To & "-" & gStatisticsDescr(spStatictics.CreditFacilitiesPurpose, Purpose2To)
+                    OldValString = "Old Purpose2To Descr:" & Val(.Item("Purpose2To").ToString()) & "-" & gStatisticsDescr(iEnumClass.spStatictics.CreditFacilitiesPurpose, Val(.Item("Purpose2To").ToString()))
+                    ValString = "New Purpose2To Descr:" & Purpose2To & "-" & gStatisticsDescr(iEnumClass.spStatictics.CreditFacilitiesPurpose, Purpose2To)
                     mybChangeHistory.AddChanges(BranchID, iCorrectionBatchID, "BankCreditLine", "Purpose2To", Val(.Item("Purpose2To").ToString()), _
                     OldValString, Purpose2To, ValString, Auto, 0, dtWorkingDate, CorrectionOpr, 0, 0, 0, DBNull.Value, Auto, 0, Nothing, Nothing)
                 End If
 
                 If Val(.Item("Purpose3From").ToString()) <> Purpose3From Then
-                    OldValString = "Old Purpose3From Descr:" & Val(.Item("Purpose3From").ToString()) & "-" & gStatisticsDescr(spStatictics.CreditFacilitiesPurpose, Val(.Item("Purpose3From").ToString()))
-                    ValString = "New Purpose3From Descr:" & Purpose3From & "-" & gStatisticsDescr(spStatictics.CreditFacilitiesPurpose, Purpose3From)
+                    OldValString = "Old Purpose3From Descr:" & Val(.Item("Purpose3From").ToString()) & "-" & gStatisticsDescr(iEnumClass.spStatictics.CreditFacilitiesPurpose, Val(.Item("Purpose3From").ToString()))
+                    ValString = "New Purpose3From Descr:" & Purpose3From & "-" & gStatisticsDescr(iEnumClass.spStatictics.CreditFacilitiesPurpose, Purpose3From)
                     mybChangeHistory.AddChanges(BranchID, iCorrectionBatchID, "BankCreditLine", "Purpose3From", Val(.Item("Purpose3From").ToString()), _
                     OldValString, Purpose3From, ValString, Auto, 0, dtWorkingDate, CorrectionOpr, 0, 0, 0, DBNull.Value, Auto, 0, Nothing, Nothing)
                 End If
 
                 If Val(.Item("Purpose3To").ToString()) <> Purpose3To Then
-                    OldValString = "Old Purpose3To Descr:" & Val(.Item("Purpose3To").ToString()) & "-" & gStatisticsDescr(spStatictics.CreditFacilitiesPurpose, Val(.Item("Purpose3To").ToString()))
-                    ValString = "New Purpose3To Descr:" & Purpose3To & "-" & gStatisticsDescr(spStatictics.CreditFacilitiesPurpose, Purpose3To)
+                    OldValString = "Old Purpose3To Descr:" & Val(.Item("Purpose3To").ToString()) & "-" & gStatisticsDescr(iEnumClass.spStatictics.CreditFacilitiesPurpose, Val(.Item("Purpose3To").ToString()))
+                    ValString = "New Purpose3To Descr:" & Purpose3To & "-" & gStatisticsDescr(iEnumClass.spStatictics.CreditFacilitiesPurpose, Purpose3To)
                     mybChangeHistory.AddChanges(BranchID, iCorrectionBatchID, "BankCreditLine", "Purpose3To", Val(.Item("Purpose3To").ToString()), _
                     OldValString, Purpose3To, ValString, Auto, 0, dtWorkingDate, CorrectionOpr, 0, 0, 0, DBNull.Value, Auto, 0, Nothing, Nothing)
                 End If
 
                 If Val(.Item("Scheme1From").ToString()) <> Scheme1From Then
-                    OldValString = "Old Scheme1From Descr:" & Val(.Item("Scheme1From").ToString()) & "-" & gStatisticsDescr(spStatictics.Scheme, Val(.Item("Scheme1From").ToString()))
-                    ValString = "New Scheme1From Descr:" & Scheme1From & "-" & gStatisticsDescr(spStatictics.Scheme, Scheme1From)
+                    OldValString = "Old Scheme1From Descr:" & Val(.Item("Scheme1From").ToString()) & "-" & gStatisticsDescr(iEnumClass.spStatictics.Scheme, Val(.Item("Scheme1From").ToString()))
+                    ValString = "New Scheme1From Descr:" & Scheme1From & "-" & gStatisticsDescr(iEnumClass.spStatictics.Scheme, Scheme1From)
                     mybChangeHistory.AddChanges(BranchID, iCorrectionBatchID, "BankCreditLine", "Scheme1From", Val(.Item("Scheme1From").ToString()), _
                     OldValString, Scheme1From, ValString, Auto, 0, dtWorkingDate, CorrectionOpr, 0, 0, 0, DBNull.Value, Auto, 0, Nothing, Nothing)
                 End If
 
                 If Val(.Item("Scheme1To").ToString()) <> Scheme1To Then
-                    OldValString = "Old Scheme1To Descr:" & Val(.Item("Scheme1To").ToString()) & "-" & gStatisticsDescr(spStatictics.Scheme, Val(.Item("Scheme1To").ToString()))
-                    ValString = "New Scheme1To Descr:" & Scheme1To & "-" & gStatisticsDescr(spStatictics.Scheme, Scheme1To)
+                    OldValString = "Old Scheme1To Descr:" & Val(.Item("Scheme1To").ToString()) & "-" & gStatisticsDescr(iEnumClass.spStatictics.Scheme, Val(.Item("Scheme1To").ToString()))
+                    ValString = "New Scheme1To Descr:" & Scheme1To & "-" & gStatisticsDescr(iEnumClass.spStatictics.Scheme, Scheme1To)
                     mybChangeHistory.AddChanges(BranchID, iCorrectionBatchID, "BankCreditLine", "Scheme1To", Val(.Item("Scheme1To").ToString()), _
                     OldValString, Scheme1To, ValString, Auto, 0, dtWorkingDate, CorrectionOpr, 0, 0, 0, DBNull.Value, Auto, 0, Nothing, Nothing)
                 End If
 
                 If Val(.Item("Scheme2From").ToString()) <> Scheme2From Then
-                    OldValString = "Old Scheme2From Descr:" & Val(.Item("Scheme2From").ToString()) & "-" & gStatisticsDescr(spStatictics.Scheme, Val(.Item("Scheme2From").ToString()))
-                    ValString = "New Scheme2From Descr:" & Scheme2From & "-" & gStatisticsDescr(spStatictics.Scheme, Scheme2From)
+                    OldValString = "Old Scheme2From Descr:" & Val(.Item("Scheme2From").ToString()) & "-" & gStatisticsDescr(iEnumClass.spStatictics.Scheme, Val(.Item("Scheme2From").ToString()))
+                    ValString = "New Scheme2From Descr:" & Scheme2From & "-" & gStatisticsDescr(iEnumClass.spStatictics.Scheme, Scheme2From)
                     mybChangeHistory.AddChanges(BranchID, iCorrectionBatchID, "BankCreditLine", "Scheme2From", Val(.Item("Scheme2From").ToString()), _
                     OldValString, Scheme2From, ValString, Auto, 0, dtWorkingDate, CorrectionOpr, 0, 0, 0, DBNull.Value, Auto, 0, Nothing, Nothing)
                 End If
 
                 If Val(.Item("Scheme2To").ToString()) <> Scheme2To Then
-                    OldValString = "Old Scheme2To Descr:" & Val(.Item("Scheme2To").ToString()) & "-" & gStatisticsDescr(spStatictics.Scheme, Val(.Item("Scheme2To").ToString()))
-                    ValString = "New Scheme2To Descr:" & Scheme2To & "-" & gStatisticsDescr(spStatictics.Scheme, Scheme2To)
+                    OldValString = "Old Scheme2To Descr:" & Val(.Item("Scheme2To").ToString()) & "-" & gStatisticsDescr(iEnumClass.spStatictics.Scheme, Val(.Item("Scheme2To").ToString()))
+                    ValString = "New Scheme2To Descr:" & Scheme2To & "-" & gStatisticsDescr(iEnumClass.spStatictics.Scheme, Scheme2To)
                     mybChangeHistory.AddChanges(BranchID, iCorrectionBatchID, "BankCreditLine", "Scheme2To", Val(.Item("Scheme2To").ToString()), _
                     OldValString, Scheme2To, ValString, Auto, 0, dtWorkingDate, CorrectionOpr, 0, 0, 0, DBNull.Value, Auto, 0, Nothing, Nothing)
                 End If
 
                 If Val(.Item("Scheme3From").ToString()) <> Scheme3From Then
-                    OldValString = "Old Scheme3From Descr:" & Val(.Item("Scheme3From").ToString()) & "-" & gStatisticsDescr(spStatictics.Scheme, Val(.Item("Scheme3From").ToString()))
-                    ValString = "New Scheme3From Descr:" & Scheme3From & "-" & gStatisticsDescr(spStatictics.Scheme, Scheme3From)
+                    OldValString = "Old Scheme3From Descr:" & Val(.Item("Scheme3From").ToString()) & "-" & gStatisticsDescr(iEnumClass.spStatictics.Scheme, Val(.Item("Scheme3From").ToString()))
+                    ValString = "New Scheme3From Descr:" & Scheme3From & "-" & gStatisticsDescr(iEnumClass.spStatictics.Scheme, Scheme3From)
                     mybChangeHistory.AddChanges(BranchID, iCorrectionBatchID, "BankCreditLine", "Scheme3From", Val(.Item("Scheme3From").ToString()), _
                     OldValString, Scheme3From, ValString, Auto, 0, dtWorkingDate, CorrectionOpr, 0, 0, 0, DBNull.Value, Auto, 0, Nothing, Nothing)
                 End If
 
                 If Val(.Item("Scheme3To").ToString()) <> Scheme3To Then
-                    OldValString = "Old Scheme3To Descr:" & Val(.Item("Scheme3To").ToString()) & "-" & gStatisticsDescr(spStatictics.Scheme, Val(.Item("Scheme3To").ToString()))
-                    ValString = "New Scheme3To Descr:" & Scheme3To & "-" & gStatisticsDescr(spStatictics.Scheme, Scheme3To)
+                    OldValString = "Old Scheme3To Descr:" & Val(.Item("Scheme3To").ToString()) & "-" & gStatisticsDescr(iEnumClass.spStatictics.Scheme, Val(.Item("Scheme3To").ToString()))
+                    ValString = "New Scheme3To Descr:" & Scheme3To & "-" & gStatisticsDescr(iEnumClass.spStatictics.Scheme, Scheme3To)
                     mybChangeHistory.AddChanges(BranchID, iCorrectionBatchID, "BankCreditLine", "Scheme3To", Val(.Item("Scheme3To").ToString()), _
                     OldValString, Scheme3To, ValString, Auto, 0, dtWorkingDate, CorrectionOpr, 0, 0, 0, DBNull.Value, Auto, 0, Nothing, Nothing)
                 End If
 
                 If Val(.Item("Industry1From").ToString()) <> Industry1From Then
-                    OldValString = "Old Industry1From Descr:" & Val(.Item("Industry1From").ToString()) & "-" & gStatisticsDescr(spStatictics.Industry, Val(.Item("Industry1From").ToString()))
-                    ValString = "New Industry1From Descr:" & Industry1From & "-" & gStatisticsDescr(spStatictics.Industry, Industry1From)
+                    OldValString = "Old Industry1From Descr:" & Val(.Item("Industry1From").ToString()) & "-" & gStatisticsDescr(iEnumClass.spStatictics.Industry, Val(.Item("Industry1From").ToString()))
+                    ValString = "New Industry1From Descr:" & Industry1From & "-" & gStatisticsDescr(iEnumClass.spStatictics.Industry, Industry1From)
                     mybChangeHistory.AddChanges(BranchID, iCorrectionBatchID, "BankCreditLine", "Industry1From", Val(.Item("Industry1From").ToString()), _
                     OldValString, Industry1From, ValString, Auto, 0, dtWorkingDate, CorrectionOpr, 0, 0, 0, DBNull.Value, Auto, 0, Nothing, Nothing)
                 End If
 
                 If Val(.Item("Industry1To").ToString()) <> Industry1To Then
-                    OldValString = "Old Industry1To Descr:" & Val(.Item("Industry1To").ToString()) & "-" & gStatisticsDescr(spStatictics.Industry, Val(.Item("Industry1To").ToString()))
-                    ValString = "New Industry1To Descr:" & Industry1To & "-" & gStatisticsDescr(spStatictics.Industry, Industry1To)
+                    OldValString = "Old Industry1To Descr:" & Val(.Item("Industry1To").ToString()) & "-" & gStatisticsDescr(iEnumClass.spStatictics.Industry, Val(.Item("Industry1To").ToString()))
+                    ValString = "New Industry1To Descr:" & Industry1To & "-" & gStatisticsDescr(iEnumClass.spStatictics.Industry, Industry1To)
                     mybChangeHistory.AddChanges(BranchID, iCorrectionBatchID, "BankCreditLine", "Industry1To", Val(.Item("Industry1To").ToString()), _
                     OldValString, Industry1To, ValString, Auto, 0, dtWorkingDate, CorrectionOpr, 0, 0, 0, DBNull.Value, Auto, 0, Nothing, Nothing)
                 End If
 
                 If Val(.Item("Industry2From").ToString()) <> Industry2From Then
-                    OldValString = "Old Industry2From Descr:" & Val(.Item("Industry2From").ToString()) & "-" & gStatisticsDescr(spStatictics.Industry, Val(.Item("Industry2From").ToString()))
-                    ValString = "New Industry2From Descr:" & Industry2From & "-" & gStatisticsDescr(spStatictics.Industry, Industry2From)
+                    OldValString = "Old Industry2From Descr:" & Val(.Item("Industry2From").ToString()) & "-" & gStatisticsDescr(iEnumClass.spStatictics.Industry, Val(.Item("Industry2From").ToString()))
+                    ValString = "New Industry2From Descr:" & Industry2From & "-" & gStatisticsDescr(iEnumClass.spStatictics.Industry, Industry2From)
                     mybChangeHistory.AddChanges(BranchID, iCorrectionBatchID, "BankCreditLine", "Industry2From", Val(.Item("Industry2From").ToString()), _
                     OldValString, Industry2From, ValString, Auto, 0, dtWorkingDate, CorrectionOpr, 0, 0, 0, DBNull.Value, Auto, 0, Nothing, Nothing)
                 End If
 
                 If Val(.Item("Industry2To").ToString()) <> Industry2To Then
-                    OldValString = "Old Industry2To Descr:" & Val(.Item("Industry2To").ToString()) & "-" & gStatisticsDescr(spStatictics.Industry, Val(.Item("Industry2To").ToString()))
-                    ValString = "New Industry2To Descr:" & Industry2To & "-" & gStatisticsDescr(spStatictics.Industry, Industry2To)
+                    OldValString = "Old Industry2To Descr:" & Val(.Item("Industry2To").ToString()) & "-" & gStatisticsDescr(iEnumClass.spStatictics.Industry, Val(.Item("Industry2To").ToString()))
+                    ValString = "New Industry2To Descr:" & Industry2To & "-" & gStatisticsDescr(iEnumClass.spStatictics.Industry, Industry2To)
                     mybChangeHistory.AddChanges(BranchID, iCorrectionBatchID, "BankCreditLine", "Industry2To", Val(.Item("Industry2To").ToString()), _
                     OldValString, Industry2To, ValString, Auto, 0, dtWorkingDate, CorrectionOpr, 0, 0, 0, DBNull.Value, Auto, 0, Nothing, Nothing)
                 End If
 
                 If Val(.Item("Industry3From").ToString()) <> Industry3From Then
-                    OldValString = "Old Industry3From Descr:" & Val(.Item("Industry3From").ToString()) & "-" & gStatisticsDescr(spStatictics.Industry, Val(.Item("Industry3From").ToString()))
-                    ValString = "New Industry3From Descr:" & Industry3From & "-" & gStatisticsDescr(spStatictics.Industry, Industry3From)
+                    OldValString = "Old Industry3From Descr:" & Val(.Item("Industry3From").ToString()) & "-" & gStatisticsDescr(iEnumClass.spStatictics.Industry, Val(.Item("Industry3From").ToString()))
+                    ValString = "New Industry3From Descr:" & Industry3From & "-" & gStatisticsDescr(iEnumClass.spStatictics.Industry, Industry3From)
                     mybChangeHistory.AddChanges(BranchID, iCorrectionBatchID, "BankCreditLine", "Industry3From", Val(.Item("Industry3From").ToString()), _
                     OldValString, Industry3From, ValString, Auto, 0, dtWorkingDate, CorrectionOpr, 0, 0, 0, DBNull.Value, Auto, 0, Nothing, Nothing)
                 End If
 
                 If Val(.Item("Industry3To").ToString()) <> Industry3To Then
-                    OldValString = "Old Industry3To Descr:" & Val(.Item("Industry3To").ToString()) & "-" & gStatisticsDescr(spStatictics.Industry, Val(.Item("Industry3To").ToString()))
-                    ValString = "New Industry3To Descr:" & Industry3To & "-" & gStatisticsDescr(spStatictics.Industry, Industry3To)
+                    OldValString = "Old Industry3To Descr:" & Val(.Item("Industry3To").ToString()) & "-" & gStatisticsDescr(iEnumClass.spStatictics.Industry, Val(.Item("Industry3To").ToString()))
+                    ValString = "New Industry3To Descr:" & Industry3To & "-" & gStatisticsDescr(iEnumClass.spStatictics.Industry, Industry3To)
                     mybChangeHistory.AddChanges(BranchID, iCorrectionBatchID, "BankCreditLine", "Industry3To", Val(.Item("Industry3To").ToString()), _
                     OldValString, Industry3To, ValString, Auto, 0, dtWorkingDate, CorrectionOpr, 0, 0, 0, DBNull.Value, Auto, 0, Nothing, Nothing)
                 End If

@@ -212,7 +212,7 @@ Public Class bBankMaster
 			' GetRecord(0) replaces rsMain with the data layer's table so the new row gets its
 			' columns. FillRs writes only Rows(0), so the added row is the one saved only when
 			' code 0 matches no record.
-			If UpdateMode = EnumClass.DataUpdateEnum.Addnew Then
+			If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
 				GetRecord(0)
 				drowMain = rsMain.NewRow
 				rsMain.Rows.Add(drowMain)

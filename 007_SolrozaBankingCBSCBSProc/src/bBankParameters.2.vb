@@ -4,7 +4,7 @@ Imports System.Linq
 Imports System.Data.SqlClient
 Imports System
 Imports Microsoft.VisualBasic
-Imports Solroza.Banking.CBS.CBSEnums.Enums
+Imports Solroza.Banking.CBS.Enums
 
 Partial Public Class bBankParameters
     Inherits BusinessCommon

@@ -183,7 +183,7 @@ Partial Public Class bBankParameters
             ' Without a loaded table FillRs has no row to write into. If the load finds no record,
             ' the table stays empty and FillRs writes nothing.
             If rsMain Is Nothing Then GetRecord()
-            If AddEdit = Enums.EnumClass.AcAddEditEnum.Edit Then
+            If AddEdit = Enums.EnumClass.AcAddEditEnum.Modify Then
                 ' RecordChanges runs before FillRs, while rsMain still holds the values last
                 ' loaded and not yet the edited ones. It is called only in Edit mode.
                 RecordChanges()

@@ -297,13 +297,13 @@ Public Class bBankReminders
             ' On insert, GetRecord(0) reloads rsMain with the table for key 0. This relies on key
             ' 0 matching no row; if it matched, FillProperties would overwrite the values set
             ' before this call.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.INSERT_DATA_MODE Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord(0)
             End If
             ' The added row becomes Rows(0) only because the table is empty at this point. FillRs
             ' always writes Rows(0).
-            If UpdateMode = DataUpdateEnum.INSERT_DATA_MODE Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)
             End If
@@ -430,10 +430,10 @@ Public Class bBankReminders
                     End Select
                     ' Each pass inserts a new row. The result of an earlier pass is overwritten,
                     ' so the return value is that of the last insert.
-                    blnretval = InsertUpdateRecord(DataUpdateEnum.INSERT_DATA_MODE)
+                    blnretval = InsertUpdateRecord(DataUpdateEnum.Insert)
                 Next
             Else
-                blnretval = InsertUpdateRecord(DataUpdateEnum.INSERT_DATA_MODE)
+                blnretval = InsertUpdateRecord(DataUpdateEnum.Insert)
             End If
 
             GenerateReminders = blnretval

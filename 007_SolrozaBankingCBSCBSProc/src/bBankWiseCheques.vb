@@ -269,7 +269,7 @@ Public Class bBankWiseCheques
             ' On insert, or when nothing has been loaded yet, the new row gets its columns from
             ' the table that GetRecord(0) loads. If that call returned a row, FillProperties would
             ' overwrite the properties before FillRs writes them.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.edInsert Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord(0)
                 rsRow = rsMain.NewRow
@@ -393,9 +393,9 @@ Public Class bBankWiseCheques
                 ClgType = intClgTp
 
                 If AppendData Then
-                    retval = InsertUpdateRecord((DataUpdateEnum.edEdit))
+                    retval = InsertUpdateRecord((DataUpdateEnum.Update))
                 Else
-                    retval = InsertUpdateRecord((DataUpdateEnum.edInsert))
+                    retval = InsertUpdateRecord((DataUpdateEnum.Insert))
                 End If
                 objML.UpdateStatusBankWise(objClg.AutoID, BankCode)
 
@@ -476,7 +476,7 @@ Public Class bBankWiseCheques
                         .SystemGenerated = 1
                         .EntryNode = NodeID
                         .TrnProcessType = TransProcessEnum.tpClearing
-                        .InsertUpdateRecord(DataUpdateEnum.edInsert)
+                        .InsertUpdateRecord(DataUpdateEnum.Insert)
                         ' This overwrites any earlier VoucherGenMsg instead of appending to it.
                         VoucherGenMsg = "Diff Voucher Generated,Acno:" & GLAc1 & " Trans Rec#:" & .TrnAuto & ",Trans Amount:" & CStr(Math.Abs(crTrnAmount)) & "||"
                         ' TrnAuto is cleared so that the second leg is inserted as its own
@@ -491,7 +491,7 @@ Public Class bBankWiseCheques
                             .CrDr = TransactionNatureEnum.tnDebit
                         End If
                         .TrnProcessType = TransProcessEnum.tpClearing
-                        .InsertUpdateRecord(DataUpdateEnum.edInsert)
+                        .InsertUpdateRecord(DataUpdateEnum.Insert)
                         VoucherGenMsg = VoucherGenMsg & "Diff Voucher Generated,Acno:" & GLAc2 & " Trans Rec#:" & .TrnAuto & _
                         "|,Trans Amount:" & CStr(Math.Abs(crTrnAmount))
 

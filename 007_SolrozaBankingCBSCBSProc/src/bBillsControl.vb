@@ -538,7 +538,7 @@ Public Class bBillsControl
         Try
             Dim dBillsControl As New dBillsControl
             Dim drNEW As DataRow
-            If UpdateMode = EnumClass.DataUpdateEnum.Edit Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Update Then
                 ' An Edit finds the stored row by base type and calling code, not by Code. If an
                 ' edit changes either of those, the lookup misses and the record takes the new-row
                 ' path below.
@@ -569,7 +569,7 @@ Public Class bBillsControl
             ' and no change would be logged.
             Call FillRs()
             InsertUpdateRecord = dBillsControl.InsertUpdateRecord(rsMain)
-            If UpdateMode = EnumClass.DataUpdateEnum.Add Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' A branch code of 0 is replaced on the public field itself, so the 9999 stays in
                 ' place for later calls on this instance.
                 If CorrectedBranchCode = 0 Then CorrectedBranchCode = 9999

@@ -384,7 +384,7 @@ Public Class bBillsControlBranch
         Try
             lObj = New dBillsControlBranch
             Select Case UpdateMode
-                Case DataUpdateEnum.iUpdate
+                Case DataUpdateEnum.Update
                     rsTable = lObj.GetRecord(BranchCode, Code, "")
                     If rsTable.Rows.Count = 0 Then
                         ' When no record exists, an update turns into an insert. The lookup with

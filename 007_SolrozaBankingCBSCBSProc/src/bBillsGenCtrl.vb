@@ -278,12 +278,12 @@ Public Class bBillsGenCtrl
             End If
             ' In Add mode a blank row is appended. FillRs fills only row 0, so this row receives
             ' the settings when the table held no rows before.
-            If UpdateMode = DataUpdateEnum.Add Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 Dim row As DataRow
                 row = rsMain.NewRow
                 rsMain.Rows.Add(row)
             End If
-            If AddEdit = AcAddEditEnum.Edit Then
+            If AddEdit = AcAddEditEnum.Modify Then
                 ' This must run before FillRs. The old values are read from row 0 of rsMain, and
                 ' once FillRs has copied the properties into that row, every old value equals its
                 ' new one and no change would be logged.

@@ -350,7 +350,7 @@ Public Class bBillsLimit
                 ' values are kept when RestoreFromHist runs for an unauthorised edit.
                 dataObj.InsRecInHist(Acno, limittype, BranchCode)
             End If
-            If UpdateMode = EnumClass.DataUpdateEnum.NewDataMode Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' The query result gives the table its columns. The blank row added to it is
                 ' what FillRs fills and the data layer saves.

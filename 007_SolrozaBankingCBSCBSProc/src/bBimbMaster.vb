@@ -152,7 +152,7 @@ Public Class bBimbMaster
             ' Add mode reloads rsMain through GetRecord(0) and then appends a blank row. FillRs
             ' and FillProperties use Rows(0), so the new values land in the appended row only when
             ' that lookup returns no rows. It also leaves ErrorStr as "Record not Found".
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.AddMode Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 GetRecord(0)
                 rsMain.Rows.Add(rsMain.NewRow)
             End If

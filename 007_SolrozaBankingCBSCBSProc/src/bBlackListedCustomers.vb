@@ -634,14 +634,14 @@ Public Class bBlackListedCustomers
                 GetRecord(AutoId)
             End If
 
-            If UpdateMode = EnumClass.DataUpdateEnum.DataNew Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
 
                 Rs = rsMain.NewRow
                 rsMain.Rows.Add(Rs)
 
             End If
 
-            If UpdateMode = EnumClass.DataUpdateEnum.DataEdit Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Update Then
                 ' blnPass is set by PassRejectForEntry, so that edit writes no field-level history
                 ' here. The authorisation is logged through UpdateChangeHistory after the save
                 ' instead.
@@ -662,7 +662,7 @@ Public Class bBlackListedCustomers
             ' re-read, not from the value set before the save.
             FillProperties()
 
-            If UpdateMode = EnumClass.DataUpdateEnum.DataNew Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' A new entry gets this single creation line only. Edits are logged field by field
                 ' in RecordChanges.
                 ADDChangeHistory(9999, "BlackListedCustomers", "AutoId", CStr(mvarAutoId), "New AutoId " & CStr(mvarAutoId), mvarAutoId, 0, mvarOperator, mvarOperator, 1, CorrectedNode, mvarAutoId, 0, Nothing, Nothing, 0)
@@ -769,7 +769,7 @@ Public Class bBlackListedCustomers
 
             Supervisor = iSpr
             Authorised = EnumClass.IsAuthorised.Yes
-            If intPassReject = EnumClass.TransactionPassRejectEnum.RejectTransaction Then
+            If intPassReject = EnumClass.TransactionPassRejectEnum.Reject Then
                 Status = EnumClass.IsCustActive.Deleted
             End If
 
@@ -777,12 +777,12 @@ Public Class bBlackListedCustomers
             ' UpdateChangeHistory below logs the authorisation instead.
             blnPass = True
 
-            PassRejectForEntry = InsertUpdateRecord(EnumClass.DataUpdateEnum.DataEdit)
+            PassRejectForEntry = InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
             If PassRejectForEntry Then
                 ' FillProperties reads a NULL customer number as 0. An entry with no linked
                 ' customer is saved without touching any customer row.
                 If CustomerNumber > 0 Then
-                    If intPassReject = EnumClass.TransactionPassRejectEnum.PassTransaction Then
+                    If intPassReject = EnumClass.TransactionPassRejectEnum.Pass Then
 
                         rsCust = New dCustomer
                         ' The customer row is changed through dCustomer directly, and only
@@ -870,7 +870,7 @@ Public Class bBlackListedCustomers
             End If
             Select Case intPassReject
 
-                Case EnumClass.TransactionPassRejectEnum.RejectTransaction
+                Case EnumClass.TransactionPassRejectEnum.Reject
                     ' With 0 and "", FillRs writes NULL to UnMarkSpr, UnMarkOpr and UnMarkRemarks.
                     ' The two dates are passed to GetDateForDB as Nothing.
                     UnMarkSpr = 0
@@ -879,7 +879,7 @@ Public Class bBlackListedCustomers
                     UnMarkDate = Nothing
                     UnMarkAuthoDate = Nothing
 
-                Case EnumClass.TransactionPassRejectEnum.PassTransaction
+                Case EnumClass.TransactionPassRejectEnum.Pass
                     UnMarkSpr = iSpr
                     ' workingDate is an Object and is stored as passed, so its form is up to the
                     ' caller.
@@ -889,10 +889,10 @@ Public Class bBlackListedCustomers
             End Select
 
 
-            PassRejectUnMarkEntry = InsertUpdateRecord(EnumClass.DataUpdateEnum.DataEdit)
+            PassRejectUnMarkEntry = InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
             If PassRejectUnMarkEntry Then
                 If CustomerNumber > 0 Then
-                    If intPassReject = EnumClass.TransactionPassRejectEnum.PassTransaction Then
+                    If intPassReject = EnumClass.TransactionPassRejectEnum.Pass Then
 
                         rsCust = New dCustomer
                         Rs = rsCust.GetRecord(CustomerNumber, "")

@@ -357,7 +357,7 @@ Public Class bBondControl
             ' In update mode this relies on an earlier GetRecord. With no row loaded, FillRs exits
             ' and the data layer gets a table with nothing filled in.
             If rsMain Is Nothing Then rsMain = New DataTable
-            If UpdateMode = EnumClass.DataUpdateEnum.AddMode Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' In add mode, the data layer's result for code 0 supplies the table, and a blank
                 ' row is appended. FillRs only writes Rows(0), so the new row is filled only when
                 ' that lookup returns no rows.

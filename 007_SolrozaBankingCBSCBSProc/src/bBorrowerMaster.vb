@@ -507,7 +507,7 @@ Public Class bBorrowerMaster
                 Call GetRecord(CustomerCode)
             End If
 
-            If UpdateMode = DataUpdateEnum.enuInsert Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' Reloads the table so NewRow gets the right columns. If the reload finds a row,
                 ' GetRecord also calls FillProperties, which replaces the current property values
                 ' with the stored ones.

@@ -275,20 +275,20 @@ Public Class bBrGradeAcTypeCharges
         Dim ret As Boolean
         Try
             dBrGrAcTypeChgs = New dBrGradeAcTypeCharges
-            If UpdateMode = EnumClass.DataUpdateEnum.UpdateAll Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Update Then
                 'Used for Insert/Update
                 dBrGrAcTypeChgs.InsertUpdateRecord(rsMain)
-                UpdateMode = EnumClass.DataUpdateEnum.RefreshData
+                UpdateMode = EnumClass.DataUpdateEnum.Insert
             End If
 
-            If UpdateMode = EnumClass.DataUpdateEnum.RefreshData Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' rsMain becomes whatever this fetch returns. Only those rows plus the rsDetail
                 ' rows reach the second save.
                 rsMain = dBrGrAcTypeChgs.GetRecord(999, 999, 999, ErrorStr)
             End If
 
-            If Not rsMain Is Nothing And UpdateMode = EnumClass.DataUpdateEnum.UpdateAll Then
+            If Not rsMain Is Nothing And UpdateMode = EnumClass.DataUpdateEnum.Update Then
                 RecordChanges()
             End If
 
@@ -421,14 +421,14 @@ Public Class bBrGradeAcTypeCharges
             If GetRecord(pBrGradeId, pAcType, pnChargesNo) Then
                 IsAuthorised = 1
                 Supervisor = pnSpr
-                If pntPassReject = EnumClass.TransactionPassRejectEnum.PassTransaction Then
+                If pntPassReject = EnumClass.TransactionPassRejectEnum.Pass Then
                     Status = 1
-                    If InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateAll) = True Then
+                    If InsertUpdateRecord(EnumClass.DataUpdateEnum.Update) = True Then
                         PassReject = True
                     End If
-                ElseIf pntPassReject = EnumClass.TransactionPassRejectEnum.RejectTransaction Then
+                ElseIf pntPassReject = EnumClass.TransactionPassRejectEnum.Reject Then
                     Status = 9
-                    If InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateAll) = True Then
+                    If InsertUpdateRecord(EnumClass.DataUpdateEnum.Update) = True Then
                         PassReject = True
                     End If
                 End If

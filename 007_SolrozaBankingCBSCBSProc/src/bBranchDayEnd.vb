@@ -157,7 +157,7 @@ Public Class bBranchDayEnd
                 dBranchMaster.ClosingTime = Now()
                 dBranchMaster.MaintainanceMode = EnumClass.BranchModeEnum.NotInMaintenance
 
-                ret = dBranchMaster.InsertUpdateRecord(DataUpdateEnum.AllData_Update)
+                ret = dBranchMaster.InsertUpdateRecord(DataUpdateEnum.Update)
                 ' The day-end data is generated only after the lock and closing time are saved. A
                 ' failed save still runs GenDataForBranchDayend, but the method then returns
                 ' False.
@@ -473,7 +473,7 @@ Public Class bBranchDayEnd
                 ' Set the Fetched value to 0
                 dblSystemVoucherNos.Value = 0
                 ' Call the bRunnings.InsertUpdate() method to insert/update the record
-                VoucherNoInitProcess = dblSystemVoucherNos.InsertUpdateRecord(DataUpdateEnum.AllData_Update)
+                VoucherNoInitProcess = dblSystemVoucherNos.InsertUpdateRecord(DataUpdateEnum.Update)
             End If
             dblSystemVoucherNos = Nothing
         Catch ex As Exception
@@ -491,7 +491,7 @@ Public Class bBranchDayEnd
                 BankPara.YearEndDate = DateAdd(DateInterval.Year, 1, CDate(BankPara.YearEndDate))
                 ' The result is False, and no dates change, when the bank parameters can't be
                 ' read.
-                YearEndDateChangeProcess = BankPara.InsertUpdateRecord(EnumClass.DataUpdateEnum.AllData_Update)
+                YearEndDateChangeProcess = BankPara.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
             End If
             BankPara = Nothing
         Catch ex As Exception
@@ -533,7 +533,7 @@ Public Class bBranchDayEnd
                 .VoucherType = VoucherTypesEnum.Cash_Voucher
                 .VoucherTakenFrom = ModuleTypesEnum.DayEnd_PL_Init_HO_Branch
                 .SystemGenerated = 1
-                .InsertUpdateRecord(DataUpdateEnum.AllData_Insert)
+                .InsertUpdateRecord(DataUpdateEnum.Insert)
                 .AcNo = pdblHOGLAc
                 ' The same With object is reused for the contra leg. Branch, date, voucher type,
                 ' status, operator and node all carry over from the first insert, and only AcNo,
@@ -545,7 +545,7 @@ Public Class bBranchDayEnd
                 Else
                     .CrDr = TransactionNatureEnum.CreditCash
                 End If
-                .InsertUpdateRecord(DataUpdateEnum.AllData_Insert)
+                .InsertUpdateRecord(DataUpdateEnum.Insert)
             End With
         Catch ex As Exception
             Throw VSTLError(ex, "GeneratePLInitEntry", gModuleName)
@@ -582,7 +582,7 @@ Public Class bBranchDayEnd
                 .TrnProcessType = TransProcessEnum.Others
                 .VoucherType = VoucherTypesEnum.Cash_Voucher
                 .VoucherTakenFrom = ModuleTypesEnum.DayEnd_Draft_GL_Init_HO_Branch
-                .InsertUpdateRecord(DataUpdateEnum.AllData_Insert)
+                .InsertUpdateRecord(DataUpdateEnum.Insert)
                 .AcNo = pdblHOGLAc
                 .Amount = Abs(pAmount)
                 If .CrDr = TransactionNatureEnum.CreditCash Then
@@ -590,7 +590,7 @@ Public Class bBranchDayEnd
                 Else
                     .CrDr = TransactionNatureEnum.CreditCash
                 End If
-                .InsertUpdateRecord(DataUpdateEnum.AllData_Insert)
+                .InsertUpdateRecord(DataUpdateEnum.Insert)
             End With
         Catch ex As Exception
             Throw VSTLError(ex, "GenerateDraftGLInitEntry", gModuleName)

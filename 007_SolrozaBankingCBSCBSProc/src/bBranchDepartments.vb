@@ -119,7 +119,7 @@ Public Class bBranchDepartments : Inherits Solroza.Banking.CBS.CBSProc.BusinessC
             dBranchDepartments = New Solroza.Banking.CBS.CBSData.dBranchDepartments
             ' Or evaluates both sides. The lookup with key 0/0 replaces rsMain and supplies the
             ' column layout, and a blank row is then added for FillRs to fill.
-            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.adModeAddNew Then
+            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 Me.GetRecord(0, 0)
                 rsMain.Rows.Add(rsMain.NewRow)

@@ -197,12 +197,12 @@ Public Class bBranchGLPL
             dBranchGLPL = New Solroza.Banking.CBS.CBSData.dBranchGLPL
             ' The lookup uses the current BranchCode with account 0 to get the column layout. A
             ' blank row is added only in add-new mode.
-            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.adModeAddNew Then
+            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 Me.GetRecord(BranchCode, 0)
             End If
 
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.adModeAddNew Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)
             End If

@@ -117,7 +117,7 @@ Public Class bBranchGrade
                 rsMain = New DataTable
                 Me.GetRecord(Me.GradeId)
             End If
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.adModeAddNew Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)
             Else
@@ -130,7 +130,7 @@ Public Class bBranchGrade
 
             ' The history entry for a new grade is written after the save call, with GradeId as
             ' both the value and the key.
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.adModeAddNew Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ADDChangeHistory(9999, "BranchGrade", "GradeId", Me.GradeId, "New GradeId " & Me.GradeId, Me.GradeId, 0, Me.CorrectedOpr, Me.CorrectedOpr _
                                               , 1, Me.CorrectedNode, Me.GradeId, 0, Nothing, Nothing, 0)
             End If

@@ -209,12 +209,12 @@ Public Class bBranchHOAccounts
             ' Insert always reloads, and an update with nothing loaded does too. The new DataTable
             ' is replaced by whatever GetRecord(0) returns, so the added row gets that table's
             ' columns.
-            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert_Data Then
+            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord(0)
             End If
 
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert_Data Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 'add a row 
                 NewRow = rsMain.NewRow
                 rsMain.Rows.Add(NewRow)
@@ -223,7 +223,7 @@ Public Class bBranchHOAccounts
 
             ' This must run before FillRs. RecordChanges compares the still-unchanged loaded row
             ' with the properties. After FillRs both would match and nothing would be logged.
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Update_Data Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Update Then
                 RecordChanges()
             End If
 
@@ -236,7 +236,7 @@ Public Class bBranchHOAccounts
             FillProperties()
 
             'Add the changes to ChangeHistory
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert_Data Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' A missing corrected branch defaults to 9999. This changes the public field, so
                 ' later calls on this object keep using 9999.
                 If Me.CorrectedBranchCode = 0 Then

@@ -371,7 +371,7 @@ Public Class bBranchInwardChqTrn
             Dim RecordDate As Object = FetchWorkingDate(0)
             ' Add mode, or no record loaded yet, starts a new row. Otherwise FillRs writes onto
             ' row 0 of the record loaded earlier by GetRecord.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.dAddMode Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' GetRecord replaces rsMain with the data layer's result for key 0, which supplies
                 ' the columns NewRow needs.
@@ -470,7 +470,7 @@ Public Class bBranchInwardChqTrn
 
             RecordDate = FetchWorkingDate(rsMain.Rows(0)("BranchCode"))
 
-            If intPassReject = TransactionPassRejectEnum.dTrnPass Then
+            If intPassReject = TransactionPassRejectEnum.Pass Then
                 rsMain.Rows(0)("RcdAuthoDate") = RecordDate
                 rsMain.Rows(0)("RcdSupervisor") = iSpr
                 rsMain.Rows(0)("RcdAuthorised") = 1
@@ -506,7 +506,7 @@ Public Class bBranchInwardChqTrn
                             .CurrencyCode = strCurrencyCode
                             ' A DBNull cheque type is stored as 0.
                             .ChequeType = IIf(IsDBNull(rsMain.Rows(0)("ChequeType")) = True, 0, rsMain.Rows(0)("ChequeType"))
-                            PassRejectForMarkReceived = .InsertUpdateRecord(DataUpdateEnum.dAddMode)
+                            PassRejectForMarkReceived = .InsertUpdateRecord(DataUpdateEnum.Insert)
                             ' Each matched head-office row gets its own branch stock book, with
                             ' start pages advancing by the page count. Example: StartNo 1001,
                             ' Pages 25 and three rows give books starting at 1001, 1026 and 1051.
@@ -527,7 +527,7 @@ Public Class bBranchInwardChqTrn
                 objChequeBookIndentTrn = Nothing
 
 
-            ElseIf intPassReject = TransactionPassRejectEnum.dTrnReject Then
+            ElseIf intPassReject = TransactionPassRejectEnum.Reject Then
 
                 ' Clearing the receipt and dispatch fields returns the consignment to the
                 ' undispatched state, so it can be dispatched again.

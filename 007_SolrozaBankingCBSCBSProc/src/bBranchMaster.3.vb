@@ -2,7 +2,7 @@ Imports System.Data.OleDb
 Imports System.io
 Imports Microsoft.VisualBasic.Compatibility
 Imports Microsoft.VisualBasic.FileIO.FileSystem
-Imports Solroza.Banking.CBS.CBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports Solroza.Banking.CBS.CBSData
 
 Partial Public Class bBranchMaster

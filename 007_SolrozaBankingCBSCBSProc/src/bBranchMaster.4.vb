@@ -113,14 +113,14 @@ Partial Public Class bBranchMaster
             ' On insert, or when nothing is loaded yet, rsMain is rebuilt from GetRecordNew(0)
             ' and given one empty row, so FillRs writes into a new row instead of any record
             ' loaded earlier.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.InsertRecord Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 Call GetRecordNew(0)
                 rsMain.Rows.Add()
             End If
 
             ' Only edits call RecordChanges, and it runs before FillRs and the save.
-            If AddEdit = AcAddEditEnum.AcEdit Then
+            If AddEdit = AcAddEditEnum.Modify Then
                 RecordChanges()
             End If
             FillRs()
@@ -129,7 +129,7 @@ Partial Public Class bBranchMaster
                 ' Properties are refilled from rsMain after a successful save, so the code,
                 ' alpha code and working date given to the admin user come from the saved row.
                 FillProperties()
-                If UpdateMode = DataUpdateEnum.InsertRecord Then
+                If UpdateMode = DataUpdateEnum.Insert Then
                     ' The admin user is made only for a new branch, and only when the save
                     ' returned True.
                     objUsers.GenerateBranchAdminUser(mvarCode, mvarAlphaCode, mvarWorkingDate)
@@ -138,7 +138,7 @@ Partial Public Class bBranchMaster
 
             If InsertUpdateRecord Then
 
-                If UpdateMode = DataUpdateEnum.InsertRecord Then
+                If UpdateMode = DataUpdateEnum.Insert Then
 
 
                     Dim objCommon As New DataCommon
@@ -157,7 +157,7 @@ Partial Public Class bBranchMaster
 
             ' This history entry is written on every insert call. It is logged under 9999,
             ' with LastCorrectionOpr in both operator arguments.
-            If UpdateMode = DataUpdateEnum.InsertRecord Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ADDChangeHistory(9999, "BranchMaster", "Code", CStr(Me.Code), "New Branch " & CStr(Me.Code) & "-" & Me.CurrencyCode, Me.Code, 0, LastCorrectionOpr, LastCorrectionOpr, 1, CorrectedNode, Me.Code, 0, Nothing, Nothing, 0)
 
             End If

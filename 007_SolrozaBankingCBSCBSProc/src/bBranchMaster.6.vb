@@ -107,14 +107,14 @@ Partial Public Class bBranchMaster
                                 ' The credit leg reuses the debit's currency, amount and other
                                 ' fields on the same object, so each pair carries equal amounts.
                                 ' It is written only when the debit insert reports success.
-                                If .InsertUpdateRecord(DataUpdateEnum.Create_record) Then
+                                If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                     .AcNo = dblNodalBCttGl
                                     .CrDr = TransactionNatureEnum.Credit
                                     .BranchCode = intBranchcode
                                     .TransactionCode = intBranchcode
                                     .Authorised = 1
                                     .TrnProcessType = TransProcessEnum.BCCTT_Transfer
-                                    .InsertUpdateRecord(DataUpdateEnum.Create_record)
+                                    .InsertUpdateRecord(DataUpdateEnum.Insert)
 
                                 End If
                             End With
@@ -157,14 +157,14 @@ Partial Public Class bBranchMaster
                                 .SystemGenerated = 1
                                 .Authorised = 1
                                 .TrnProcessType = TransProcessEnum.BCCTT_Transfer
-                                If .InsertUpdateRecord(DataUpdateEnum.Create_record) Then
+                                If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                     .AcNo = dblNodalBCttGl
                                     .CrDr = TransactionNatureEnum.Credit
                                     .BranchCode = intBranchcode
                                     .TransactionCode = intBranchcode
                                     .Authorised = 1
                                     .TrnProcessType = TransProcessEnum.BCCTT_Transfer
-                                    .InsertUpdateRecord(DataUpdateEnum.Create_record)
+                                    .InsertUpdateRecord(DataUpdateEnum.Insert)
 
                                 End If
                             End With

@@ -238,7 +238,7 @@ Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bBranchTrnLim
 
         Try
             Dim rdapp As New Solroza.Banking.CBS.CBSData.dBranchTrnLimit
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.AddNewMode Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' Nothing converts to branch 0 and 0 to currency "0". The call only loads rsMain
                 ' so a row with the table's columns can be added. FillRs writes Rows(0), so the
                 ' added row is the one filled only when this lookup returns no rows. A match would
@@ -266,7 +266,7 @@ Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bBranchTrnLim
             End If
 
             ' This history entry is written whether or not the save returned True.
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.AddNewMode Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 If CorrectedBranchCode = 0 Then CorrectedBranchCode = 9999
                 Dim biz As New bCurrency
                 Dim NumCode As Int16

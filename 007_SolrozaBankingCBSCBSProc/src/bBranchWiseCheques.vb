@@ -306,7 +306,7 @@ Public Class bBranchWiseCheques
             ' For an insert, rsMain is replaced by the data layer's table for record 0. That
             ' record is expected to match no row, so FillProperties is skipped and the current
             ' property values survive. A blank row is then added to receive them.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.InsertNew Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord(0)
 
@@ -442,9 +442,9 @@ Public Class bBranchWiseCheques
                 ClgDate = vrClgDate
                 ClgType = intClgTp
                 If blnExist Then
-                    blnTemp = InsertUpdateRecord(DataUpdateEnum.UpdateCurrent)
+                    blnTemp = InsertUpdateRecord(DataUpdateEnum.Update)
                 Else
-                    blnTemp = InsertUpdateRecord(DataUpdateEnum.InsertNew)
+                    blnTemp = InsertUpdateRecord(DataUpdateEnum.Insert)
                 End If
 
                 ' This runs for every record whether or not its save succeeded. It uses the
@@ -523,7 +523,7 @@ Public Class bBranchWiseCheques
                         .SystemGenerated = 1
                         .TrnProcessType = TransProcessEnum.TransClearing
                         .EntryNode = NodeID
-                        .InsertUpdateRecord(DataUpdateEnum.InsertNew)
+                        .InsertUpdateRecord(DataUpdateEnum.Insert)
                         ' The message lists each leg, separated by "|".
                         VoucherGenMsg = "Diff Voucher Generated,Acno:" & dblSusAcno & " Trans Rec#:" & .TrnAuto & ",Diff Amount:" & Math.Abs(crTrnAmount) & "|"
 
@@ -537,7 +537,7 @@ Public Class bBranchWiseCheques
                         Else
                             .CrDr = TransactionNatureEnum.Receipt
                         End If
-                        .InsertUpdateRecord(DataUpdateEnum.InsertNew)
+                        .InsertUpdateRecord(DataUpdateEnum.Insert)
                         VoucherGenMsg = VoucherGenMsg & "Diff Voucher Generated,Acno:" & dblClgAcno & " Trans Rec#:" & .TrnAuto & ",Diff Amount:" & Math.Abs(crTrnAmount)
 
                     End With
@@ -595,7 +595,7 @@ Public Class bBranchWiseCheques
             ' result is not checked.
             If GetRecord(lgAutoNo) Then
                 RecdByBranch = 1
-                Me.InsertUpdateRecord(DataUpdateEnum.UpdateCurrent)
+                Me.InsertUpdateRecord(DataUpdateEnum.Update)
             End If
             MarkChequesRecdByBranch = blnSuccess
         Catch ex As Exception

@@ -133,7 +133,7 @@ Public Class bBrokerMaster
 
         Try
             dBrokerMaster = New CBSData.dBrokerMaster
-            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.GetStructureForInsert Then
+            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' GetRecord(0) replaces this table with the structure returned for code zero. A
                 ' blank row is then appended.
                 rsMain = New DataTable

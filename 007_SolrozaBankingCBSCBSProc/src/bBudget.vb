@@ -173,7 +173,7 @@ Public Class bBudget
             dDelivery = New CBSData.dBudget
             ' AndAlso stops the update-mode check from mattering when nothing has been loaded yet.
             ' Either way a fresh row is needed.
-            If rsMain Is Nothing OrElse UpdateMode = Enums.EnumClass.DataUpdateEnum.GetStructureForInsert Then
+            If rsMain Is Nothing OrElse UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' Loads with all-zero keys to get the table's columns, then appends a blank row
                 ' for FillRs to fill.
                 GetRecord(0, 0, 0)

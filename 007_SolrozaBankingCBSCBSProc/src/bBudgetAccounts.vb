@@ -74,7 +74,7 @@ Public Class bBudgetAccounts
                 rsMain = New DataTable
                 GetRecord(BudgetId)
             End If
-            If UpdateMode = EnumClass.DataUpdateEnum.AddNewRecord Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 Dim dr As DataRow = rsMain.NewRow
                 rsMain.Rows.Add(dr)
             End If

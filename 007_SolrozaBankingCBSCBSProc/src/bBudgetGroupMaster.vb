@@ -229,7 +229,7 @@ Public Class bBudgetGroupMaster
             End If
             ' Add mode appends a blank row before FillRs, so there is a row 0 to fill even
             ' when no record was found.
-            If UpdateMode = EnumClass.DataUpdateEnum.Add Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 rsTemp = rsMain.NewRow
                 rsMain.Rows.Add(rsTemp)
             End If

@@ -193,14 +193,14 @@ Partial Public Class bBUDGETMAINGROUPMASTER
                 rsMain = New DataTable
                 GetRecord(code)
             End If
-            If UpdateMode = EnumClass.DataUpdateEnum.Add Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 rsTemp = rsMain.NewRow
                 rsMain.Rows.Add(rsTemp)
             End If
             ' RecordChanges must run before FillRs. It reads the old values from row 0 of
             ' rsMain and compares them with the properties, and FillRs then overwrites that
             ' row with the property values.
-            If UpdateMode = EnumClass.DataUpdateEnum.Edit Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Update Then
                 Call RecordChanges()
             End If
 
@@ -213,7 +213,7 @@ Partial Public Class bBUDGETMAINGROUPMASTER
             code = rsMain.Rows(0).Item("Code")
             ' An Add is logged here as a single "New Code" entry. Edits are instead logged
             ' field by field by RecordChanges before the save.
-            If UpdateMode = EnumClass.DataUpdateEnum.Add Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
 
                 Call ADDChangeHistory(9999, "BudgetMainGroupMaster", "Code", code, _
                                       "New Code " & code, code, 0, _

@@ -383,7 +383,7 @@ Public Class bBudgetPraposal
                 GetRecord(BudgetYear, BranchCode, BudgetId)
             End If
             ' Other modes add no row, so an update writes over the loaded row 0.
-            If UpdateMode = DataUpdateEnum.NewRecord Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 Dim mrow As DataRow
                 mrow = rsMain.NewRow
                 rsMain.Rows.Add(mrow)

@@ -222,7 +222,7 @@ Public Class bBulletinBoard
             objEx = New CBSData.dBulletInBoard
             ' A new record, or a call before anything was loaded, needs a table whose columns
             ' match what FillRs writes.
-            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.AddNewData Then
+            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New Data.DataTable
                 ' GetRecord replaces rsMain with the table returned for Auto 0. That table
                 ' supplies the column layout, and the blank row is appended to it below.

@@ -213,7 +213,7 @@ Public Class bBullionParameters
 
             ' For a new record, GetRecord(0) loads the table, and a blank row is appended before
             ' FillRs fills it.
-            If UpdateMode = EnumClass.DataUpdateEnum.AddNewData Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 Call Me.GetRecord(0)
                 rsMain.Rows.Add(rsMain.NewRow())
             Else

@@ -304,7 +304,7 @@ Public Class bBullionRates
             ' data layer returns. The lookup key must match no row: a match would run
             ' FillProperties and replace the values the caller set before FillRs copies them. A
             ' miss also leaves Trn0551 in ErrorStr, even after a successful add.
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.AddNewMode Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 GetRecord(0, Date.MinValue, False, 0)
                 rsMain.Rows.Add(rsMain.NewRow)
             End If
@@ -317,7 +317,7 @@ Public Class bBullionRates
             FillRs()
 
             InsertUpdateRecord = objData.InsertUpdateRecord(rsMain)
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.AddNewMode Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' An unset branch falls back to 9999, and the public field keeps that value
                 ' afterwards.
                 If CorrectedBranchCode = 0 Then

@@ -278,7 +278,7 @@ Public Class bBullionStocks
             ' Guards against a call made before any record was loaded.
             If IsNothing(rsMain) Then rsMain = New DataTable
 
-            If UpdateMode = EnumClass.DataUpdateEnum.InsertMode Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' The return value is ignored; this call only replaces rsMain with the table the
                 ' data layer returns for type 0 and Nothing, which becomes Date.MinValue for a
                 ' Date parameter. The new row below takes that table's columns. When no row is
@@ -290,7 +290,7 @@ Public Class bBullionStocks
             ' the edited properties. Once FillRs has copied the properties into the row, every
             ' field would match and no change would be logged. Edit mode needs rsMain holding the
             ' row read by GetRecord, since RecordChanges reads Rows(0) directly.
-            If UpdateMode = EnumClass.DataUpdateEnum.EditMode Then RecordChanges()
+            If UpdateMode = EnumClass.DataUpdateEnum.Update Then RecordChanges()
             FillRs()
 
             InsertUpdateRecord = objData.InsertUpdateRecord(rsMain)
@@ -298,7 +298,7 @@ Public Class bBullionStocks
             ' once the data layer returns becomes the object's state.
             FillProperties()
 
-            If UpdateMode = EnumClass.DataUpdateEnum.InsertMode Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' A branch code of 0 falls back to 9999, and the field keeps that value for later
                 ' calls.
                 If CorrectedBranchCode = 0 Then CorrectedBranchCode = 9999

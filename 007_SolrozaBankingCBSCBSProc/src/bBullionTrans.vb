@@ -263,12 +263,12 @@ Public Class bBullionTrans : Inherits BusinessCommon
         Dim rsTemp As New dBullionTrans
         Try
             rsTemp = New dBullionTrans
-            If UpdateMode = EnumClass.DataUpdateEnum.InsertMode Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 If rsMain Is Nothing Then
                     rsMain = New DataTable
                 End If
             End If
-            If UpdateMode = EnumClass.DataUpdateEnum.InsertMode Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' This replaces rsMain. If any row comes back, FillProperties overwrites the
                 ' values the caller set before FillRs runs.
                 GetRecord(0, mvarTrnDate)

@@ -300,7 +300,7 @@ Public Class bBuyerMaster
             ' on Rows(0). Call GetRecord first for updates.
             If rsMain Is Nothing Then rsMain = New DataTable
 
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.InsertData Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' This call reloads rsMain so the new row gets the columns FillRs writes to. The
                 ' new row is added after any rows returned, and FillRs only fills Rows(0), so the
                 ' insert relies on this lookup returning no rows.

@@ -438,12 +438,12 @@ Public Class bCIBILGapDataEntry : Inherits BusinessCommon
             dmCIBILGapDataEntry = New Solroza.Banking.CBS.CBSData.dCIBILGapDataEntry
             ' In AddNewMode the table is always rebuilt from the data layer, so NewRow below gets
             ' that table's column layout.
-            If (rsMain Is Nothing) Or (UpdateMode = Enums.EnumClass.DataUpdateEnum.AddNewMode) Then
+            If (rsMain Is Nothing) Or (UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert) Then
                 rsMain = New DataTable
                 GetRecord(AutoNo)
             End If
 
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.AddNewMode Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' The new row is appended to the table returned by the data layer. It does not
                 ' replace any row already there.
                 dr = rsMain.NewRow()
@@ -705,12 +705,12 @@ Public Class bCIBILGapDataEntry : Inherits BusinessCommon
                 ' This is set before InsertUpdateRecord is called, so the save skips
                 ' RecordChanges.
                 Authorised = 1
-                If intPassReject = Enums.EnumClass.TransactionPassRejectEnum.PassTransaction Then
+                If intPassReject = Enums.EnumClass.TransactionPassRejectEnum.Pass Then
                     Status = 0
                 Else
                     Status = 9
                 End If
-                If InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.ModifyMode) Then
+                If InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update) Then
                     PassReject = True
                 End If
             End If

@@ -282,12 +282,12 @@ Public Class bCMSCollAgentCityMap
         Try
             objdCMSCollAgentCityMapInsertUpdate = New dCMSCollAgentCityMap
 
-            If UpdateMode = DataUpdateEnum.AddMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 If rsMain Is Nothing Then
                     rsMain = New DataTable()
                 End If
             End If
-            If UpdateMode = DataUpdateEnum.AddMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' This reloads rsMain from the data layer so the new row has its columns.
                 ' FillRs always writes row 0, so this relies on the lookup for code 0
                 ' returning no rows, which makes the appended row row 0.
@@ -300,7 +300,7 @@ Public Class bCMSCollAgentCityMap
             ' History must be written before FillRs, because RecordChanges reads the old
             ' values from row 0 and the new ones from the properties; once FillRs runs, both
             ' sides are the same.
-            If UpdateMode = DataUpdateEnum.ModifyMode Then
+            If UpdateMode = DataUpdateEnum.Update Then
                 ' Changes are only logged while the record is still unauthorised.
                 If Me.Authorised = 0 Then
                     RecordChanges(UpdateMode)
@@ -343,7 +343,7 @@ Public Class bCMSCollAgentCityMap
 
         Try
             RecordChanges = False
-            If UpdateMode = DataUpdateEnum.AddMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 RecordChanges = True
                 Exit Function
             End If

@@ -210,7 +210,7 @@ Public Class bCMSCollAgentMapping
             dCMSCollAgentMapping = New Solroza.Banking.CBS.CBSData.dCMSCollAgentMapping
             ' With no table loaded yet, or when a new record is asked for, the save starts from
             ' one blank row. An edit after GetRecord instead reuses the loaded row in place.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.NewRecord Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' This replaces rsMain with the data layer's table so the new row gets its
                 ' columns. When no row comes back, the properties the caller already set are kept.

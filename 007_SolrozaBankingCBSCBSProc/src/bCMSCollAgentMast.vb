@@ -290,19 +290,19 @@ Public Class bCMSCollAgentMast
         Dim objData As New VirData.dCMSCollAgentMast
         Try
             objData = New VirData.dCMSCollAgentMast
-            If UpdateMode = VirEnums.DataUpdateEnum.Add_Mode Then
+            If UpdateMode = VirEnums.DataUpdateEnum.Insert Then
                 If rsMain Is Nothing Then
                     rsMain = New DataTable
                 End If
             End If
-            If UpdateMode = VirEnums.DataUpdateEnum.Add_Mode Then
+            If UpdateMode = VirEnums.DataUpdateEnum.Insert Then
                 ' Loading agent code 0 gives rsMain the table's columns, so NewRow can be filled
                 ' by FillRs. The new row is then added to the table.
                 GetRecord(0)
                 Dim dr As DataRow = rsMain.NewRow
                 rsMain.Rows.Add(dr)
             End If
-            If UpdateMode = VirEnums.DataUpdateEnum.Update_Mode Then
+            If UpdateMode = VirEnums.DataUpdateEnum.Update Then
                 If Authorised = 0 Then
                     ' RecordChanges must run before FillRs, because it compares the row, which
                     ' still holds the stored values, with the new property values. After FillRs
@@ -352,7 +352,7 @@ Public Class bCMSCollAgentMast
             ' The result is True only when at least one of the five logged fields differs.
             RecordChanges = False
             ' Additions are not logged, so a new agent has no history batch.
-            If UpdateMode = VirEnums.DataUpdateEnum.Add_Mode Then
+            If UpdateMode = VirEnums.DataUpdateEnum.Insert Then
                 Return True
             End If
             If objHistory Is Nothing Then

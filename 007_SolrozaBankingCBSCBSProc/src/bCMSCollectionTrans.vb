@@ -529,7 +529,7 @@ Public Class bCMSCollectionTrans
             ' Keeps the later rsMain checks from failing when nothing has been loaded yet.
             If IsNothing(rsMain) Then rsMain = New DataTable
 
-            If UpdateMode = DataUpdateEnum.NewRecord Then
+            If UpdateMode = DataUpdateEnum.Insert Then
 
                 ' Loads the result for AutoNo 0 to obtain the column layout. Its False result, and
                 ' the Trn0551 text it leaves in ErrorStr, are ignored.
@@ -744,7 +744,7 @@ Public Class bCMSCollectionTrans
                             objDailyColl.OCCStatus = CShort(lStatus)
                     End Select
 
-                    lRetValue = objDailyColl.InsertUpdateRecord(DataUpdateEnum.UpdateRecord)
+                    lRetValue = objDailyColl.InsertUpdateRecord(DataUpdateEnum.Update)
 
                 End If
 
@@ -1030,7 +1030,7 @@ Public Class bCMSCollectionTrans
                             lRetValue = True
                         End If
 
-                        If lRetValue Then .InsertUpdateRecord(DataUpdateEnum.NewRecord)
+                        If lRetValue Then .InsertUpdateRecord(DataUpdateEnum.Insert)
 
                         ' Links the entry to the posted transaction. PassRejectBatch saves this
                         ' column with the other authorisation fields.
@@ -1114,7 +1114,7 @@ Public Class bCMSCollectionTrans
                     Else
                         Dim ClgScroll As String = String.Empty
 
-                        If Not .InsertUpdateRecord(DataUpdateEnum.NewRecord) Then
+                        If Not .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                             ErrorStr = objClamas.ErrorStr
                             objClamas = Nothing
                         Else
@@ -1195,7 +1195,7 @@ Public Class bCMSCollectionTrans
 
                         lRetValue = True
 
-                        If lRetValue Then .InsertUpdateRecord(DataUpdateEnum.NewRecord)
+                        If lRetValue Then .InsertUpdateRecord(DataUpdateEnum.Insert)
 
                         R("DailyAuto") = .TrnAuto
 
@@ -1228,7 +1228,7 @@ Public Class bCMSCollectionTrans
                             lRetValue = True
                         End If
 
-                        If lRetValue Then .InsertUpdateRecord(DataUpdateEnum.NewRecord)
+                        If lRetValue Then .InsertUpdateRecord(DataUpdateEnum.Insert)
 
                     End If
 

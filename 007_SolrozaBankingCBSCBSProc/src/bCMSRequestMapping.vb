@@ -297,7 +297,7 @@ Public Class bCMSRequestMapping
             ' A fresh row is built only when nothing is loaded or a new record is requested.
             ' Otherwise the row from the last GetRecord is overwritten, so an update needs that
             ' call to have found a row first. Without one, row 0 is missing and FillRs throws.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.NewRecord Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' This call only supplies the column layout: rsMain becomes the table returned for
                 ' keys -1, -1. The row added next becomes row 0 only if that lookup returns no

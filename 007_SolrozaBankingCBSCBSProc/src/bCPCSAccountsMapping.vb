@@ -187,7 +187,7 @@ Public Class bCPCSAccountsMapping
             ' writes nothing.
             If IsNothing(rsMain) = True Then rsMain = New DataTable()
             ' No RecordExists check is made here before adding.
-            If UpdateMode = DataUpdateEnum.dAdd Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' Reloads rsMain with the result for account 0 so the new row becomes Rows(0), the
                 ' one FillRs writes, which requires that result to be empty. When nothing is
                 ' found, this also leaves Trn0551 in ErrorStr after the add.

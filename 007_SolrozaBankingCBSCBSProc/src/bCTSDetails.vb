@@ -528,7 +528,7 @@ Public Class bCTSDetails
             clsMain = New CBSData.dCTSDetails
             ' Without a prior load, edit mode falls back to adding a row. If a load ran but found
             ' no record, rsMain is empty, and edit mode fails at Rows(0) in FillRs.
-            If rsMain Is Nothing OrElse UpdateMode = DataUpdateEnum.AddnewMode Then
+            If rsMain Is Nothing OrElse UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' This loads the column set into rsMain before a blank row is added. It relies on
                 ' no record having Auto -1. If one did, FillProperties would overwrite the values

@@ -220,7 +220,7 @@ Public Class bCTSImages
         Try
             vData = New dCTSImages
 
-            If rsMain Is Nothing OrElse UpdateMode = DataUpdateEnum.Add Then
+            If rsMain Is Nothing OrElse UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' This gives rsMain the table's columns. It relies on -1 matching no record.
                 ' If a row came back, FillProperties would overwrite the values the caller set

@@ -505,7 +505,7 @@ Public Class bCTSTransactions
             ' A missing table or Add mode starts a fresh row. In any other mode rsMain must still
             ' hold a table with a row, normally from an earlier GetRecordByAuto that returned
             ' True. Otherwise FillRs fails on Rows(0).
-            If (rsMain Is Nothing) OrElse UpdateMode = Enums.EnumClass.DataUpdateEnum.Add Then
+            If (rsMain Is Nothing) OrElse UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' This replaces the New DataTable above with the table returned for key -1. The
                 ' path depends on that table having no rows. FillProperties then does not run and

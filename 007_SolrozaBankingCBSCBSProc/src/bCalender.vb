@@ -158,7 +158,7 @@ Public Class bCalender
             dtCal = New CBSData.dCalender
             ' A new row is appended, but FillRs and FillProperties only work on Rows(0). The row
             ' saved is the new one only when the GetRecord(0, 0, date) lookup returns no rows.
-            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.ADD Then
+            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord(0, 0, mvarHolidayDate)
                 Dim newRow As DataRow
@@ -166,19 +166,19 @@ Public Class bCalender
                 rsMain.Rows.Add(newRow)
                 ' UpdateMode is ByRef, so the caller gets back the mode actually used. It is ADD
                 ' whenever rsMain was Nothing, whatever mode was passed in.
-                UpdateMode = Enums.EnumClass.DataUpdateEnum.ADD
+                UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert
             Else
-                UpdateMode = Enums.EnumClass.DataUpdateEnum.EDIT
+                UpdateMode = Enums.EnumClass.DataUpdateEnum.Update
             End If
             ' RecordChanges compares Rows(0), still holding the loaded values, against the
             ' properties. It must run before FillRs overwrites that row, or it would see no
             ' differences.
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.EDIT Then RecordChanges()
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Update Then RecordChanges()
             FillRs()
             bOp = dtCal.InsertUpdateRecord(rsMain)
             ' Reloads the properties from the saved row, so a code stored as null reads back as 0.
             FillProperties()
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.ADD Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' With no branch set, history is written under 9999.
                 If CorrectedBranchCode = 0 Then CorrectedBranchCode = 9999
 
@@ -230,14 +230,14 @@ Public Class bCalender
                         BranchCode = Val(BranchIDs(i))
                         HolidayDate = HolidayDt
                         HolidayCode = HolidayCd
-                        UpdateMode = IIf(bOp, Enums.EnumClass.DataUpdateEnum.EDIT, Enums.EnumClass.DataUpdateEnum.ADD)
+                        UpdateMode = IIf(bOp, Enums.EnumClass.DataUpdateEnum.Update, Enums.EnumClass.DataUpdateEnum.Insert)
                         bOp = InsertUpdateRecord(UpdateMode)
                     Else
                         If GetRecord(Val(BranchIDs(i)), HolidayCd, HolidayDt) = False Then
                             HolidayCode = HolidayCd
                             HolidayDate = HolidayDt
                             BranchCode = Val(BranchIDs(i))
-                            bOp = InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.ADD)
+                            bOp = InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert)
                         End If
                     End If
                 Next i
@@ -354,7 +354,7 @@ Public Class bCalender
                         HolidayType = 1
                         ' Every weekly off day is saved as a new record with code 999 and type 1,
                         ' one week apart up to and including dEnddate.
-                        bOp = InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.ADD)
+                        bOp = InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert)
                         iDayCount = DateAdd(DateInterval.Day, 7, iDayCount)
                     Loop
                 Next ixCount1
@@ -427,7 +427,7 @@ Public Class bCalender
                                 HolidayCode = 999
                                 HolidayDate = iDayCount
                                 HolidayType = 1
-                                bOp = InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.ADD)
+                                bOp = InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert)
                                 iDayCount = DateAdd(DateInterval.Day, 7, iDayCount)
                             Loop
                         Next ixCount1

@@ -239,14 +239,14 @@ Public Class bCallBackAccountHistory
         Dim rsRow As DataRow
         Try
             ds = New dCallBackAccountHistory
-            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.AddNewMode Then
+            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' When no row comes back, FillProperties is skipped, so values the caller set on
                 ' the properties carry into FillRs.
                 GetRecord(0)
             End If
 
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.AddNewMode Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsRow = rsMain.NewRow
                 rsMain.Rows.Add(rsRow)
                 ' A new mark request starts at Status 1 with Authorised 0 and waits for a checker
@@ -257,7 +257,7 @@ Public Class bCallBackAccountHistory
                 End If
             End If
 
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.ModifyMode Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Update Then
                 ' An unmark request moves the row to Status 2 and clears Authorised, so it needs a
                 ' fresh checker pass.
                 If Indicator = 2 Then
@@ -315,7 +315,7 @@ Public Class bCallBackAccountHistory
                     If intPassReject = Enums.EnumClass.TransactionPassRejectEnum.Reject Then
                         rsMain.Rows.Item(0).Item("Status") = 9
                     End If
-                    If intPassReject = Enums.EnumClass.TransactionPassRejectEnum.Passing Then
+                    If intPassReject = Enums.EnumClass.TransactionPassRejectEnum.Pass Then
                         ' The account flag is changed in its own data-layer call, before the
                         ' history row is saved below.
                         blnRetVal = ds.UpdateAccountCallBackStatus(rsMain.Rows.Item(0).Item("Acno"), Enums.EnumClass.AuthoIDEnum.Mark)
@@ -325,7 +325,7 @@ Public Class bCallBackAccountHistory
 
                     rsMain.Rows.Item(0).Item("Authorised") = 1
 
-                    If intPassReject = Enums.EnumClass.TransactionPassRejectEnum.Passing Then
+                    If intPassReject = Enums.EnumClass.TransactionPassRejectEnum.Pass Then
                         blnRetVal = ds.UpdateAccountCallBackStatus(rsMain.Rows.Item(0).Item("Acno"), Enums.EnumClass.AuthoIDEnum.UnMark)
                         rsMain.Rows.Item(0).Item("UnMarkSpr") = pSpr
                     ElseIf intPassReject = Enums.EnumClass.TransactionPassRejectEnum.Reject Then

@@ -380,7 +380,7 @@ Partial Public Class bCallerWorkDetail
         Try
             Dim objData As New dCallerWorkDetail
             If rsMain Is Nothing Then rsMain = New DataTable
-            If UpdateMode = DataUpdateEnum.Insert_Data Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' Loading id 0 gives rsMain the table's columns so NewRow gets them. The new row
                 ' is row 0, which FillRs writes, only when id 0 returns no row. When it finds
                 ' none, this call also sets message to "Record Not Found".

@@ -80,14 +80,14 @@ Public Class bCapitalBidderMst
             ' UpdateMode itself is left unchanged.
             If rsMain Is Nothing Then
                 rsMain = New DataTable
-                ActualUpdateMode = Enums.EnumClass.DataUpdateEnum.AddNewMode
+                ActualUpdateMode = Enums.EnumClass.DataUpdateEnum.Insert
             End If
 
-            If ActualUpdateMode = Enums.EnumClass.DataUpdateEnum.AddNewMode Then
+            If ActualUpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 Call GetRecord(Acno)
             End If
 
-            If ActualUpdateMode = Enums.EnumClass.DataUpdateEnum.AddNewMode Then
+            If ActualUpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsR = rsMain.NewRow
                 rsMain.Rows.Add(rsR)
             Else

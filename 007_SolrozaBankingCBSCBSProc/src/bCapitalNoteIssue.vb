@@ -178,13 +178,13 @@ Public Class bCapitalNoteIssue
             ' With no record loaded, an update is forced to become an insert.
             If rsMain Is Nothing Then
                 rsMain = New DataTable
-                ActualUpdate = DataUpdateEnum.InsertMode
+                ActualUpdate = DataUpdateEnum.Insert
             End If
 
             ' Reloads rsMain from the data layer for id 0, so the new row is built on that table's
             ' columns.
-            If ActualUpdate = DataUpdateEnum.InsertMode Then GetRecord(0)
-            If ActualUpdate = DataUpdateEnum.InsertMode Then
+            If ActualUpdate = DataUpdateEnum.Insert Then GetRecord(0)
+            If ActualUpdate = DataUpdateEnum.Insert Then
                 JustInsertedRow = rsMain.NewRow
                 rsMain.Rows.Add(JustInsertedRow)
             Else
@@ -619,7 +619,7 @@ Public Class bCapitalNoteIssue
                 ObjDailyTrans.AuthorisationNode = CShort(EntryNode)
                 ObjDailyTrans.AuthorisationTime = ObjDailyTrans.EntryTime
                 ObjDailyTrans.ChequeDate = WorkingDate
-                EnumDataUpdate = DataUpdateEnum.InsertMode
+                EnumDataUpdate = DataUpdateEnum.Insert
                 If ObjDailyTrans.InsertUpdateRecord(EnumDataUpdate) = False Then
                     ErrorStr &= ObjDailyTrans.ErrorStr & "|"
                 End If
@@ -663,7 +663,7 @@ Public Class bCapitalNoteIssue
                     ' By pass Minimum Balance check 
                     .IsAcOpenedFromCapitalNotes = True
 
-                    EnumDataUpdate = DataUpdateEnum.InsertMode
+                    EnumDataUpdate = DataUpdateEnum.Insert
                     If .InsertUpdateRecord(EnumDataUpdate) = False Then
                         ErrorStr &= .ErrorStr & "|"
                     End If
@@ -734,7 +734,7 @@ Public Class bCapitalNoteIssue
                         .InterestPayment = 1
                     End With
                     If .IsValid() = True Then
-                        EnumDataUpdate = DataUpdateEnum.InsertMode
+                        EnumDataUpdate = DataUpdateEnum.Insert
                         If .InsertUpdateRecord(EnumDataUpdate) = False Then
                             ErrorStr &= .ErrorStr & "|"
                         Else
@@ -778,7 +778,7 @@ Public Class bCapitalNoteIssue
                 ' The issue is marked expired only when no error was collected. The IsExpired
                 ' check above then refuses a second generation.
                 TCapitalNoteIssue.IsExpired = 1
-                TCapitalNoteIssue.InsertUpdateRecord(DataUpdateEnum.UpdateMode)
+                TCapitalNoteIssue.InsertUpdateRecord(DataUpdateEnum.Update)
             End If
             TCapitalNoteIssue = Nothing
         Catch insException As Exception

@@ -776,7 +776,7 @@ Partial Public Class bCardLogTrnDetailFile
       ' This only matters in Edit mode, because Add mode replaces rsMain through GetRecord(0)
       ' below.
       If IsNothing(rsMain) Then rsMain = New DataTable
-      If UpdateMode = Enums.EnumClass.DataUpdateEnum.Add Then
+      If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
         ' The table returned by GetRecord(0) provides the columns that NewRow and FillRs depend
         ' on. Its result is ignored, but when no row matches 0 it still sets ErrorStr to "Record
         ' not found". In that case the caller's property values are kept. If a row did match,

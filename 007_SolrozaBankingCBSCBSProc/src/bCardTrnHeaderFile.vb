@@ -286,7 +286,7 @@ Public Class bCardTrnHeaderFile
             ' Update mode writes into the row loaded by an earlier GetRecord. With no loaded row,
             ' FillRs has nothing to fill.
             If IsNothing(rsMain) Then rsMain = New DataTable
-            If UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.DataAddMode Then
+            If UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' Reloads rsMain from the data layer so the new row carries its columns. A False
                 ' result is ignored here but leaves ErrorStr set to "Record not found". FillRs
                 ' writes only Rows(0), so the table must be empty before the new row is added.

@@ -315,7 +315,7 @@ Public Class bCashDepoScrollMst
             ' replaced at once by the lookup with zero keys and Nothing, which for a Date is
             ' Date.MinValue. The lookup result is ignored, and a blank row is then added for
             ' FillRs to fill.
-            If rsMain Is Nothing OrElse UpdateMode = EnumClass.DataUpdateEnum.DataAddMode Then
+            If rsMain Is Nothing OrElse UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord(0, 0, Nothing)
                 dr = rsMain.NewRow

@@ -107,13 +107,13 @@ Public Class bCashInTransitParameter : Inherits BusinessCommon
             ' survive for RecordChanges to compare. This has to happen before FillRs overwrites
             ' the row.
             If GetRecord(CurrencyCode, False) Then
-                llUpdate = DataUpdateEnum.cDataUpdate
+                llUpdate = DataUpdateEnum.Update
                 RecordChanges()
             Else
-                llUpdate = DataUpdateEnum.cDataInsert
+                llUpdate = DataUpdateEnum.Insert
             End If
 
-            If llUpdate = DataUpdateEnum.cDataInsert Then
+            If llUpdate = DataUpdateEnum.Insert Then
                 ' An insert starts from an empty table, so a blank row is added for FillRs to
                 ' write into.
                 rsMain.Rows.Add(rsMain.NewRow)

@@ -255,7 +255,7 @@ Public Class bCashWithdrawalRequest
             If IsNothing(rsMain) Then
                 rsMain = New DataTable
             End If
-            If UpDateMode = EnumClass.DataUpdateEnum.AddNew Then
+            If UpDateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' The result is ignored. This call only replaces rsMain with the table the data
                 ' layer returns for key 0, whose columns the new row takes.
                 GetRecord(0)

@@ -725,7 +725,7 @@ Public Class bCashier
             ' Add mode, or a missing table, starts a fresh row. Any other mode writes the values
             ' back into the row that GetRecordByCurrCode last loaded into rsMain, so that lookup
             ' must have returned a row before an update is saved.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Add Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' NewRow takes its columns from whatever table this call leaves in rsMain. The
                 ' call asks for an empty currency and code 0, and only the resulting column layout
@@ -959,7 +959,7 @@ Public Class bCashier
                 Me.Code = Me.mvarTCashierNo
                 Me.CurrencyCode = TellerCurrency
                 ' Add mode overwrites BalanceDate and PDate with the branch working date.
-                If InsertUpdateRecord(DataUpdateEnum.Add) = False Then
+                If InsertUpdateRecord(DataUpdateEnum.Insert) = False Then
                     Me.ErrorStr = Me.ErrorStr & String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0136"), TellerCurrency) & "|"
                     IsValidCashier = False
                     Exit Function
@@ -1131,7 +1131,7 @@ Public Class bCashier
                     ' assignment.
                     mvarCode = HeadCashierCode
                     mvarCurrencyCode = Trim(rs.Rows(i).Item("Code"))
-                    bIsSuccess = InsertUpdateRecord(DataUpdateEnum.Add)
+                    bIsSuccess = InsertUpdateRecord(DataUpdateEnum.Insert)
                     If bIsSuccess = True Then
                         ' New codes are appended to whatever text the caller passed in
                         ' sOutHDCashNos.

@@ -235,7 +235,7 @@ Public Class bCashierAccounts
 
             ' For an insert, the table returned for auto number -1 supplies the column layout. A
             ' blank row is appended so FillRs always has a row 0 to write to.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.InsertData Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecordByAutoNo(-1)
                 rNewRow = rsMain.NewRow
@@ -244,7 +244,7 @@ Public Class bCashierAccounts
             End If
             ' The change log must run before FillRs, while row 0 still holds the stored values to
             ' compare against. Approvals and rejections are not logged as field changes.
-            If UpdateMode = DataUpdateEnum.UpdateData AndAlso Not blnPass AndAlso Not blnReject Then
+            If UpdateMode = DataUpdateEnum.Update AndAlso Not blnPass AndAlso Not blnReject Then
                 Call CashierAccountRecordChanges()
             End If
             FillRs()
@@ -373,7 +373,7 @@ Public Class bCashierAccounts
                 If AuthOption = AuthoIDEnum.CorrectionPass Then
                     objDctrlbth.UpdateCorrectionBatch(lBatchID, BranchID, LSupervisor, "", False)
                 End If
-                If InsertUpdateRecord(DataUpdateEnum.UpdateData) Then
+                If InsertUpdateRecord(DataUpdateEnum.Update) Then
                     Pass = True
                 End If
             End If
@@ -408,7 +408,7 @@ Public Class bCashierAccounts
                 Else
                     Status = MakerCheckerEnum.Rejected
                 End If
-                If InsertUpdateRecord(DataUpdateEnum.UpdateData) Then
+                If InsertUpdateRecord(DataUpdateEnum.Update) Then
                     Return True
                 End If
             End If

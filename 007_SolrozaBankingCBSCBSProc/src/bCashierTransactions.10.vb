@@ -256,7 +256,7 @@ Partial Public Class bCashierTransactions
             End With
 
             With objVaultTrn
-                If .InsertUpdateRecord(iCBSEnums.EnumClass.DataUpdateEnum.NewData) = True Then
+                If .InsertUpdateRecord(iCBSEnums.EnumClass.DataUpdateEnum.Insert) = True Then
                     'Generate Tteller Gl Entry
                     If objBankParameter.TellerGLAcEntryReqd = 1 Then
                         With .MyDailyTrn
@@ -283,7 +283,7 @@ Partial Public Class bCashierTransactions
                                 .Authorised = 0
                                 .AuthorisationNode = 0
                             End If
-                            If .InsertUpdateRecord(iCBSEnums.EnumClass.DataUpdateEnum.NewData) = True Then
+                            If .InsertUpdateRecord(iCBSEnums.EnumClass.DataUpdateEnum.Insert) = True Then
                                 ' Updating daily auto number in cashier
                                 rsMain = objDCashier.GetRecord(mvarAuto, mvarTrnDate, mvarBranchCode)
                                 With rsMain
@@ -587,7 +587,7 @@ Partial Public Class bCashierTransactions
                         Me.Status = (Solroza.Banking.CBS.Enums.EnumClass.TransactionStatusEnum.RejectTransaction)
                     End If
                     Me.Authorised = iCBSEnums.EnumClass.DailyDailyTransAuthorizationEnum.Authorised
-                    If (Me.InsertUpdateRecord(iCBSEnums.EnumClass.DataUpdateEnum.UpdateData, False) = False) Then
+                    If (Me.InsertUpdateRecord(iCBSEnums.EnumClass.DataUpdateEnum.Update, False) = False) Then
                         Me.ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0162")
                     End If
                     'Update Cashier Only authorisation flag for Ack
@@ -610,7 +610,7 @@ Partial Public Class bCashierTransactions
                     objDCashierServer.UpdateAutoirseByScrollId(CType(Me.TrnDate, Date), Me.ScrollID, lngCashierAuto, iBranchId)
                 Else
                     Me.Authorised = iCBSEnums.EnumClass.DailyDailyTransAuthorizationEnum.Authorised
-                    If (Me.InsertUpdateRecord(iCBSEnums.EnumClass.DataUpdateEnum.UpdateData, False) = False) Then
+                    If (Me.InsertUpdateRecord(iCBSEnums.EnumClass.DataUpdateEnum.Update, False) = False) Then
                         Me.ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0162")
                     End If
                 End If

@@ -53,7 +53,7 @@ Partial Public Class bCashierTransactions
                     ' Must run after Debit is reduced. For example, opening 1000, credit 500 and
                     ' debit 300 (now 200 after a 100 reversal) give 1300.
                     .ClosingBalance = .OpeningBalance + .Credit - .Debit
-                    .InsertUpdateRecord(DataUpdateEnum.cDataUpdate)
+                    .InsertUpdateRecord(DataUpdateEnum.Update)
                 End If
             End With
 

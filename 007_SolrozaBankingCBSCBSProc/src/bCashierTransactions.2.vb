@@ -1,6 +1,6 @@
 Imports iCBSData.Data
 Imports iCBSData.Data.DataUtility
-Imports iCBSEnums.Enums
+Imports Solroza.Banking.CBS.Enums
 
 Partial Public Class bCashierTransactions
     Inherits BusinessCommon

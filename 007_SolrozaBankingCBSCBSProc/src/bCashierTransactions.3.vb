@@ -123,7 +123,7 @@ Partial Public Class bCashierTransactions
 			' In add mode, account-to-account and intra-teller entries not diverted for
 			' authorisation take the stored-procedure path. They post everything there and skip
 			' the row-based save below.
-			If UpdateMode = DataUpdateEnum.Add_Mode And (OptionId = eReceiptPayment.AcToAcReceipt Or OptionId = eReceiptPayment.AcToAcPayment Or OptionId = eReceiptPayment.IntraTellerPayment Or OptionId = eReceiptPayment.IntraTellerReceipt) And Not DivertForAutho Then
+			If UpdateMode = DataUpdateEnum.Insert And (OptionId = eReceiptPayment.AcToAcReceipt Or OptionId = eReceiptPayment.AcToAcPayment Or OptionId = eReceiptPayment.IntraTellerPayment Or OptionId = eReceiptPayment.IntraTellerReceipt) And Not DivertForAutho Then
 				mvarCurrencyAmount = mvarAmount
 				mvarCurrencyRate = 1
 				If mvarCurrencyCode = "" Then
@@ -183,7 +183,7 @@ Partial Public Class bCashierTransactions
 						blnCanUpdate = GenerateTransEntries_SP()
 						objDCashSP = Nothing
 						MyDailyTrn.TrnAuto = DailyAuto
-						MyDailyTrn.UpdateTrnSplForMOF(DataUpdateEnum.Add_Mode)
+						MyDailyTrn.UpdateTrnSplForMOF(DataUpdateEnum.Insert)
 						GoTo CashDepoEntry
 					End If
 				End If
@@ -191,14 +191,14 @@ Partial Public Class bCashierTransactions
 TranEntry:
 			' GetRecord with auto number 0 loads an empty table for the new row. The transaction
 			' date is then forced to the branch working date.
-			If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Add_Mode Then
+			If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
 				rsMain = New DataTable
 				Call GetRecord(0, TrnDate, BranchCode)
 				Dim tmpDate As Object = FetchWorkingDate(BranchCode)
 				TrnDate = tmpDate
 			End If
 
-			If UpdateMode = DataUpdateEnum.Add_Mode Then
+			If UpdateMode = DataUpdateEnum.Insert Then
 				mvarCurrencyAmount = mvarAmount
 				mvarCurrencyRate = 1
 				If mvarCurrencyCode = "" Then
@@ -245,7 +245,7 @@ TranEntry:
 				FillProperties()
 				OptionId = objDior
 
-				If UpdateMode = DataUpdateEnum.Add_Mode Then
+				If UpdateMode = DataUpdateEnum.Insert Then
 					'~~~ Update Cashier Denominations 
 					If OnlyDenominationEntry = True Then
 						MyCashierObj.Code = CashierNumber
@@ -298,7 +298,7 @@ TranEntry:
 						End With
 					End If
 				Else
-					If UpdateMode = DataUpdateEnum.Update_Mode Then
+					If UpdateMode = DataUpdateEnum.Update Then
 						MyCashierObj.Code = CashierNumber
 						MyCashierObj.BranchCode = BranchCode
 
@@ -343,7 +343,7 @@ TranEntry:
 				' receiving teller. The account becomes that teller's GL account, the Cr/Dr and
 				' option are swapped, and the scroll ID and batch number are shared.
 				' mvarToCashierNo is cleared first, so the nested call does not post a third leg.
-				If UpdateMode = DataUpdateEnum.Add_Mode Then
+				If UpdateMode = DataUpdateEnum.Insert Then
 					If mvarToCashierNo > 0 Then
 						If (OptionId = eReceiptPayment.IntraTellerPayment And CrDr = eCrDr_Type.Cash_Debit) Or (OptionId = eReceiptPayment.IntraTellerReceipt And CrDr = eCrDr_Type.Clearing_Credit) Then
 							If GetTellerGLAcno(mvarToCashierNo, lToAcno, strCurrCode, blnIsHoCash) Then
@@ -370,7 +370,7 @@ TranEntry:
 
 								CashHandlingChgAmount = Auto
 
-								InsertUpdateRecord(DataUpdateEnum.Add_Mode, False, 0)
+								InsertUpdateRecord(DataUpdateEnum.Insert, False, 0)
 							End If
 							TempToCashierNo = Nothing
 						End If
@@ -381,7 +381,7 @@ CashDepoEntry:
 			' The deposit slip is marked paid only after a successful add. It uses lAcno, captured
 			' at entry, because mvarAcNo may have been swapped to the teller GL account for the
 			' second leg.
-			If blnCanUpdate And UpdateMode = DataUpdateEnum.Add_Mode Then
+			If blnCanUpdate And UpdateMode = DataUpdateEnum.Insert Then
 				If CashDepoScrollNo > 0 Then
 					Dim objCash As New Solroza.Banking.CBS.CBSData.dCashDepoScrollMst
 					objCash.MarkAsPaid(CashDepoScrollNo, TrnDate, BranchCode, DailyAuto, Auto, CLng(lAcno))
@@ -428,7 +428,7 @@ CashDepoEntry:
 						.Code = mvarCashierNumber
 						.BranchCode = mvarBranchCode
 						.CurrencyCode = mvarCurrencyCode
-						.InsertUpdateRecord(DataUpdateEnum.Add_Mode)
+						.InsertUpdateRecord(DataUpdateEnum.Insert)
 						blnRecFound = .GetRecordByCurrCode(mvarBranchCode, mvarCurrencyCode, mvarCashierNumber)
 					End If
 				End If
@@ -566,7 +566,7 @@ CashDepoEntry:
 						.ClosingBalance = .OpeningBalance + .Credit - .Debit
 					End If
 					' not updated in the case of Set Disc.
-					If .InsertUpdateRecord(DataUpdateEnum.Update_Mode) Then
+					If .InsertUpdateRecord(DataUpdateEnum.Update) Then
 						UpdateCashier = True
 					End If
 				End If

@@ -45,7 +45,7 @@ Partial Public Class bCashierTransactions
                             .AuthorisationNode = EntryNode
                             .TrnProcessType = TransProcessEnum.BATCHSETTLEMENT
                         End If
-                        blnDone = .InsertUpdateRecord(DataUpdateEnum.NewRecord)
+                        blnDone = .InsertUpdateRecord(DataUpdateEnum.Insert)
                     End With
 
                     ' The With target was taken before rsMain is reloaded on the next line, so the
@@ -96,7 +96,7 @@ Partial Public Class bCashierTransactions
                                 .Authorised = 1
                                 .SystemGenerated = 1
                                 .DenominationFlag = 1
-                                .InsertUpdateRecord(DataUpdateEnum.NewRecord)
+                                .InsertUpdateRecord(DataUpdateEnum.Insert)
                             End With
                         End If
                     End If
@@ -174,7 +174,7 @@ Partial Public Class bCashierTransactions
                                     .TrnProcessType = TransProcessEnum.BATCHSETTLEMENT
                                 End If
                             End If
-                            blnDone = .InsertUpdateRecord(DataUpdateEnum.NewRecord)
+                            blnDone = .InsertUpdateRecord(DataUpdateEnum.Insert)
                             str = MyDailyTrn.Particulars
                         End With
                     Else
@@ -196,7 +196,7 @@ Partial Public Class bCashierTransactions
                                         ' The flag is set only for the duration of the partial
                                         ' update and is cleared straight after.
                                         MyDailyTrn.IsDenoEntryFromCashier = True
-                                        MyDailyTrn.InsertUpdateRecord(DataUpdateEnum.PartialUpdate)
+                                        MyDailyTrn.InsertUpdateRecord(DataUpdateEnum.Update)
                                         MyDailyTrn.IsDenoEntryFromCashier = False
                                     End If
                                 Next
@@ -213,7 +213,7 @@ Partial Public Class bCashierTransactions
                                 MyDailyTrn.CashierAuto = Auto
                                 MyDailyTrn.TrnProcessType = TransProcessEnum.CASHIER_DENO
                                 MyDailyTrn.IsDenoEntryFromCashier = True
-                                blnDone = MyDailyTrn.InsertUpdateRecord(DataUpdateEnum.PartialUpdate)
+                                blnDone = MyDailyTrn.InsertUpdateRecord(DataUpdateEnum.Update)
                                 MyDailyTrn.IsDenoEntryFromCashier = False
                                 blnDone = ReleaseToken(BranchCode, TokenID)
                             End If
@@ -280,7 +280,7 @@ Partial Public Class bCashierTransactions
                             .TrnProcessType = TransProcessEnum.CASHIER_DENO
                             .IsDenoEntryFromCashier = True
 
-                            .InsertUpdateRecord(DataUpdateEnum.PartialUpdate)
+                            .InsertUpdateRecord(DataUpdateEnum.Update)
 
                             objDTrns = New dDailytransactions
                             ' The denomination flag is then updated for the whole batch of the
@@ -360,7 +360,7 @@ Partial Public Class bCashierTransactions
                                 .CashierAuto = mvarAuto
                                 .CashierOption = mvarOptionID
 
-                                blnDone = .InsertUpdateRecord(DataUpdateEnum.NewRecord)
+                                blnDone = .InsertUpdateRecord(DataUpdateEnum.Insert)
                                 If blnDone Then
                                     rsMain = objDCashier.GetRecord(mvarAuto, mvarTrnDate, mvarBranchCode)
 
@@ -438,7 +438,7 @@ Partial Public Class bCashierTransactions
                                         .CashierAuto = 0
                                         .CashierOption = mvarOptionID
 
-                                        If .InsertUpdateRecord(DataUpdateEnum.NewRecord) Then
+                                        If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                             intScrollID = .ScrollID
                                             intBatchNo = .TDBatchNumber
 
@@ -458,7 +458,7 @@ Partial Public Class bCashierTransactions
                                             .TrnProcessType = TransProcessEnum.BATCHSETTLEMENT
                                             .CashierOption = mvarOptionID
 
-                                            If .InsertUpdateRecord(DataUpdateEnum.NewRecord) Then
+                                            If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                                 ' The cashier row takes the second leg's ScrollID
                                                 ' and TrnAuto, while the message below shows the
                                                 ' first leg's scroll.
@@ -558,7 +558,7 @@ Partial Public Class bCashierTransactions
 
                             ' On a failed insert the loop exits. Rows already inserted remain, and
                             ' the cashier row is not updated.
-                            If Not .InsertUpdateRecord(DataUpdateEnum.NewRecord) Then
+                            If Not .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                 blnDone = False
                                 Exit Select
                             Else
@@ -600,7 +600,7 @@ Partial Public Class bCashierTransactions
                                 MyDailyTrn.DenominationFlag = 1
                                 MyDailyTrn.TrnProcessType = TransProcessEnum.CASHIER_DENO
                                 MyDailyTrn.IsDenoEntryFromCashier = True
-                                MyDailyTrn.InsertUpdateRecord(DataUpdateEnum.PartialUpdate)
+                                MyDailyTrn.InsertUpdateRecord(DataUpdateEnum.Update)
                                 MyDailyTrn.IsDenoEntryFromCashier = False
                             End If
                         Next
@@ -620,7 +620,7 @@ Partial Public Class bCashierTransactions
                         .TrnProcessType = TransProcessEnum.BATCHSETTLEMENT
                         ' The auto-authorised voucher is inserted as a new record. The returned
                         ' value reflects the cashier-row save that follows.
-                        blnDone = .InsertUpdateRecord(DataUpdateEnum.NewRecord)
+                        blnDone = .InsertUpdateRecord(DataUpdateEnum.Insert)
                     End With
 
                     With rsMain
@@ -685,7 +685,7 @@ Partial Public Class bCashierTransactions
                             ' overwrite it on the same object. It is put back before the teller
                             ' entry is generated.
                             str = .Particulars
-                            If Not .InsertUpdateRecord(DataUpdateEnum.NewRecord) Then
+                            If Not .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                 ErrorStr = ErrorStr & "Error Generating Nostro GL A/c Entry|"
                                 blnDone = False
                                 Exit Select
@@ -733,7 +733,7 @@ Partial Public Class bCashierTransactions
                                                 .CurrencyAmount = .Amount
                                                 .Particulars = "Exchange on Currency Conversion Against Batch# " & intBatchNo
                                                 .TrnProcessType = TransProcessEnum.BATCHSETTLEMENT
-                                                If Not .InsertUpdateRecord(DataUpdateEnum.NewRecord) Then
+                                                If Not .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                                     ErrorStr = ErrorStr & "Error Generating Income On Currency Dr Nostro GL A/c Entry|"
                                                     blnDone = False
                                                     Exit Select
@@ -747,7 +747,7 @@ Partial Public Class bCashierTransactions
                                                     .CurrencyAmount = .Amount
                                                     .Particulars = "Exchange on Currency Conversion Against Batch# " & intBatchNo
                                                     .TrnProcessType = TransProcessEnum.BATCHSETTLEMENT
-                                                    If Not .InsertUpdateRecord(DataUpdateEnum.NewRecord) Then
+                                                    If Not .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                                         ErrorStr = ErrorStr & "Error Generating Income On Currency Cr GL A/c Entry|"
                                                         blnDone = False
                                                         Exit Select
@@ -771,7 +771,7 @@ Partial Public Class bCashierTransactions
                                                 .CurrencyAmount = .Amount
                                                 .Particulars = "Income on Currency Conversion Against Batch# " & intBatchNo
                                                 .TrnProcessType = TransProcessEnum.BATCHSETTLEMENT
-                                                If Not .InsertUpdateRecord(DataUpdateEnum.NewRecord) Then
+                                                If Not .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                                     ErrorStr = ErrorStr & "Error Generating Income On Currency Dr Nostro GL A/c Entry|"
                                                     blnDone = False
                                                     Exit Select
@@ -785,7 +785,7 @@ Partial Public Class bCashierTransactions
                                                     .CurrencyAmount = .Amount
                                                     .Particulars = "Income on Currency Conversion Against Batch# " & intBatchNo
                                                     .TrnProcessType = TransProcessEnum.BATCHSETTLEMENT
-                                                    If Not .InsertUpdateRecord(DataUpdateEnum.NewRecord) Then
+                                                    If Not .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                                         ErrorStr = ErrorStr & "Error Generating Income On Currency Cr GL A/c Entry|"
                                                         blnDone = False
                                                         Exit Select
@@ -827,7 +827,7 @@ Partial Public Class bCashierTransactions
                                     .TDBatchNumber = intBatchNo
                                     .Status = 0
                                     .PaymentDone = 0
-                                    blnDone = .InsertUpdateRecord(DataUpdateEnum.NewRecord)
+                                    blnDone = .InsertUpdateRecord(DataUpdateEnum.Insert)
                                 End With
                                 ' A linked auction is settled directly when the entry is not
                                 ' diverted, and otherwise through the authorisation path.
@@ -912,7 +912,7 @@ Partial Public Class bCashierTransactions
                         .Particulars = .Particulars & "  Auction No. " & MYTrnSelectedBidObj.AuctionNumber & " And License Number : " & MYTrnSelectedBidObj.LicenseNumber
                         str = .Particulars
 
-                        If Not .InsertUpdateRecord(DataUpdateEnum.NewRecord) Then
+                        If Not .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                             ErrorStr = ErrorStr & "Error Generating Nostro GL A/c Entry|"
                             blnDone = False
                             Exit Select
@@ -970,7 +970,7 @@ Partial Public Class bCashierTransactions
                                                 Else
                                                     .IsReceive = 1
                                                 End If
-                                                blnDone = .InsertUpdateRecord(DataUpdateEnum.PartialUpdate)
+                                                blnDone = .InsertUpdateRecord(DataUpdateEnum.Update)
                                             End With
                                         End If
                                     End If
@@ -991,7 +991,7 @@ Partial Public Class bCashierTransactions
                                                 Else
                                                     .IsPayment = 1
                                                 End If
-                                                blnDone = .InsertUpdateRecord(DataUpdateEnum.PartialUpdate)
+                                                blnDone = .InsertUpdateRecord(DataUpdateEnum.Update)
                                             End With
                                         End If
                                     End If

@@ -256,7 +256,7 @@ Partial Public Class bCashierTransactions
                 If .TrnType = TransTypesEnum.Cash_Deposit Then .ScrollID = 0
                 ' The voucher is inserted as a new record. Any failure is rethrown wrapped
                 ' with this procedure and module name.
-                .InsertUpdateRecord(DataUpdateEnum.NewRecord)
+                .InsertUpdateRecord(DataUpdateEnum.Insert)
             End With
         Catch Ex As Exception
             Throw VSTLError(Ex, ThisProcedure, gModuleName)

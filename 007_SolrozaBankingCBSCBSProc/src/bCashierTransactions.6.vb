@@ -185,7 +185,7 @@ Partial Public Class bCashierTransactions
                 Me.Status = 9
                 blnReject = True
 
-                If Me.InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateRecord) = False Then
+                If Me.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update) = False Then
                     Reject = False
                     ErrorStr &= GetBusinessMessage(BusinessResource.CommonResource, "Msg0163") & "|"
                     GoTo RejectNoConfirm
@@ -250,7 +250,7 @@ Partial Public Class bCashierTransactions
                     bLA.Status = 9
                     bLA.AuthoriseDate = CDate(TrnDate)
                     bLA.AuthorisedNode = iAuthoNode
-                    bLA.InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateRecord)
+                    bLA.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                     bLA = Nothing
                 End If
 
@@ -262,7 +262,7 @@ Partial Public Class bCashierTransactions
                     bLP.Status = 9
                     bLP.AuthoriseDate = CDate(TrnDate)
                     bLP.AuthorisedNode = iAuthoNode
-                    bLP.InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateRecord)
+                    bLP.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                     bLP = Nothing
                 End If
 
@@ -275,7 +275,7 @@ Partial Public Class bCashierTransactions
                     bLS.Status = 9
                     bLS.AuthoriseDate = CDate(TrnDate)
                     bLS.AuthorisedNode = iAuthoNode
-                    bLS.InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateRecord)
+                    bLS.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                     bLS = Nothing
                 End If
 
@@ -290,7 +290,7 @@ Partial Public Class bCashierTransactions
                                 .AuthoReceiveNode = EntryNode
                                 .AuthoReceiveDate = TrnDate
                                 .IsReceive = 0
-                                .InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateRecord)
+                                .InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                             End With
                         End If
                     End If
@@ -302,7 +302,7 @@ Partial Public Class bCashierTransactions
                                 .AuthoPaymentNode = EntryNode
                                 .AuthoPaymentDate = TrnDate
                                 .IsPayment = 0
-                                .InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateRecord)
+                                .InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                             End With
                         End If
                     End If

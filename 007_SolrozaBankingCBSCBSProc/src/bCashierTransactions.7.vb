@@ -1,6 +1,6 @@
 Option Explicit On
 Imports Solroza.Banking.CBS.CBSData
-Imports Solroza.Banking.CBS.CBSEnums
+Imports Solroza.Banking.CBS.Enums
 Partial Public Class bCashierTransactions
     Inherits BusinessCommon
 

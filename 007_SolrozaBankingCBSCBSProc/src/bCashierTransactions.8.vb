@@ -237,7 +237,7 @@ Partial Public Class bCashierTransactions
                 .Expired = 0
                 .MaxCount = 1
                 .ExpiryDate = DateAdd(DateInterval.Day, 1, TrnDate)
-                SendToBulletinBoard = .InsertUpdateRecord(DataUpdateEnum.chInsert)
+                SendToBulletinBoard = .InsertUpdateRecord(DataUpdateEnum.Insert)
             End With
         Catch ex As Exception
             Throw VSTLError(ex, "SendToBulletinBoard", gModuleName)
@@ -282,10 +282,10 @@ Partial Public Class bCashierTransactions
         Try
             ' A reject is applied only when the record loads. If it does not load, the check
             ' below fails too and the function returns False.
-            If pPassInd = TransactionPassRejectEnum.chTransactionReject AndAlso Me.GetRecord(pAutoNo, pTrnDate, pBranchId) Then
+            If pPassInd = TransactionPassRejectEnum.Reject AndAlso Me.GetRecord(pAutoNo, pTrnDate, pBranchId) Then
                 Me.Status = TransactionStatusEnum.chTransactionReject
                 blnReject = True
-                Return Me.InsertUpdateRecord(DataUpdateEnum.chUpdate, False, 0)
+                Return Me.InsertUpdateRecord(DataUpdateEnum.Update, False, 0)
             End If
             ' On pass, the source record's values are loaded first so that the new record
             ' inherits them, apart from the fields set below.
@@ -306,7 +306,7 @@ Partial Public Class bCashierTransactions
                     ' This inserts a second record for the receiving cashier as option 5,
                     ' credit, already authorised and marked received. The source voucher is
                     ' touched only if this insert succeeds.
-                    blnResult = Me.InsertUpdateRecord(DataUpdateEnum.chInsert, False, 0)
+                    blnResult = Me.InsertUpdateRecord(DataUpdateEnum.Insert, False, 0)
                     If blnResult = True Then
                         If objDCashier Is Nothing Then
                             objDCashier = New dCashierTransactions

@@ -116,7 +116,7 @@ Public Class bCellProviderMaster
                 Me.GetRecord(Code)
             End If
 
-            If UpdateMode = DataUpdateEnum.enmAdd Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 rsTemp = rsMain.NewRow
                 rsMain.Rows.Add(rsTemp)
             Else
@@ -132,7 +132,7 @@ Public Class bCellProviderMaster
 			Call FillProperties()
             ' History for a new code is written only after the save call returns, so a failed save
             ' leaves no history entry.
-            If UpdateMode = DataUpdateEnum.enmAdd Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 Call ADDChangeHistory(9999, "CellProviderMaster", "Code", CStr(Code), "New Code " & CStr(Code), Code, 0, Operator_Renamed, Operator_Renamed, 1, CShort(NodeId), Code, 0.0, Nothing, Nothing, 0)
             End If
 

@@ -357,7 +357,7 @@ Partial Public Class bChangeHistory
                 ' loaded yet, so each AddChanges call inserts exactly one new history row. In
                 ' every other case row 0 of the last loaded record is overwritten and saved as an
                 ' update.
-                If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.StartNewRecord Then
+                If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                     rsMain = New DataTable
                     ' This call only supplies the column layout that NewRow needs, and it is
                     ' expected to return no rows. If rows came back, FillProperties would
@@ -543,7 +543,7 @@ Partial Public Class bChangeHistory
 
             ' AddChanges returns True once this save returns without an exception. The Boolean the
             ' save yields is not looked at.
-            InsertUpdateRecord(DataUpdateEnum.StartNewRecord)
+            InsertUpdateRecord(DataUpdateEnum.Insert)
             AddChanges = True
 
         Catch excp As Exception

@@ -1,4 +1,4 @@
-Imports Solroza.Banking.CBS.CBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports Solroza.Banking.CBS.Enums
 Imports Solroza.Banking.CBS.CBSData
 Imports Solroza.Banking.CBS.CBSCommon

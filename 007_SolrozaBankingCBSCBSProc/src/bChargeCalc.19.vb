@@ -76,7 +76,7 @@ Partial Public Class bChargeCalc
                         ' parsed from a day-month-year string, which depends on how CDate
                         ' reads it under the current culture.
                         mEndDate = CDate(mMonth & "-" & Month(mOpeningDate) & "-" & Year(mOpeningDate))
-                        If objChargeCalc.DBType = DataBaseTypeEnum.SQL Then
+                        If objChargeCalc.DBType = DataBaseTypeEnum.SQLSERVER Then
                             ' On SQL Server the "##" prefix names a global temp table, and the
                             ' terminal id keeps each terminal's table separate.
                             mCh2ou = "##Charges" & pTerminalId

@@ -119,7 +119,7 @@ Partial Public Class bChargeCalc
 							' built before the per-account calculation. This is done only for a
 							' full run.
 							If rsCM.Item("GroupCode") = 10 And rsCM.Item("ChargesNo") <> "153" And rsCM.Item("ChargesNo") <> "154" And rsCM.Item("ChargesNo") <> "9033" Then
-								If chgObj.DBType = Enums.EnumClass.DataBaseTypeEnum.fSQL Then
+								If chgObj.DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
 									' SQL uses a "##" global temp table. The name includes branch
 									' and account type so each pair gets its own table, which is
 									' dropped after its account loop.
@@ -232,7 +232,7 @@ CalChegNow:
 							If rsFinalOutPut.Rows.Count >= 1 Then rsFinalOutPut.Rows(rsFinalOutPut.Rows.Count - 1).Item("AcName") = mvarAcName
 SkipThisCharge: 
 						Next 
-						If chgObj.DBType = Enums.EnumClass.DataBaseTypeEnum.fSQL Then
+						If chgObj.DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
 							chgObj.DropTempTableExist(mStrTmptable, False)
 						Else
 							chgObj.DropTableExist(mStrTmptable, False)

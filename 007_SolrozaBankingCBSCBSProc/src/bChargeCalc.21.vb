@@ -6,7 +6,7 @@ Imports Microsoft.VisualBasic
 Imports System
 Imports System.Data.SqlClient
 Imports Solroza.Banking.CBS.CBSData
-Imports Solroza.Banking.CBS.CBSEnums
+Imports Solroza.Banking.CBS.Enums
 
 Partial Public Class bChargeCalc : Inherits BusinessCommon
 

@@ -1,4 +1,4 @@
-Imports iCBSEnums.Enums
+Imports Solroza.Banking.CBS.Enums
 Imports Solroza.Banking.CBS.CBSData
 Partial Public Class bChargeCalc
     Inherits BusinessCommon

@@ -242,7 +242,7 @@ Partial Public Class bChargeCalc
                                         ' Cash) Or Other Or Agent Or (Refund_Debit And TrnType
                                         ' 15). The Other and Agent terms pass whatever CrDr is,
                                         ' within the CrDr >= 4 range already required above.
-                                        If objDaily.CrDr = TransactionNatureEnum.Debit And objDaily.VoucherType = Enums.VoucherTypesEnum.Cash Or objDaily.VoucherType = Enums.VoucherTypesEnum.Other Or objDaily.VoucherTakenFrom = ModuleTypesEnum.Agent Or (objDaily.CrDr = TransactionNatureEnum.Refund_Debit And objDaily.TrnType = 15) Then
+                                        If objDaily.CrDr = TransactionNatureEnum.Debit And objDaily.VoucherType = Enums.EnumClass.VoucherTypesEnum.Cash Or objDaily.VoucherType = Enums.EnumClass.VoucherTypesEnum.Other Or objDaily.VoucherTakenFrom = ModuleTypesEnum.Agent Or (objDaily.CrDr = TransactionNatureEnum.Refund_Debit And objDaily.TrnType = 15) Then
                                         Else
                                             objDaily.ErrorStr = objDaily.ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0342") & "|"
                                             Return False
@@ -336,12 +336,12 @@ Partial Public Class bChargeCalc
             Select Case objDaily.CrDr
                 Case TransactionNatureEnum.Credit, TransactionNatureEnum.Reversal_Credit, TransactionNatureEnum.Refund_Credit
                     Select Case objDaily.VoucherType
-                        Case Enums.VoucherTypesEnum.PO
+                        Case Enums.EnumClass.VoucherTypesEnum.PO
                             If dtAcDetails.Rows(0).Item("BaseType") <> BaseTypeEnum.TimeDeposits Then
                                 objDaily.ErrorStr = objDaily.ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0127") & "|"
                                 Return False
                             End If
-                        Case Enums.VoucherTypesEnum.CR_Clearing, Enums.VoucherTypesEnum.DR_Clearing
+                        Case Enums.EnumClass.VoucherTypesEnum.CR_Clearing, Enums.EnumClass.VoucherTypesEnum.DR_Clearing
                             If dtAcDetails.Rows(0).Item("BaseType") = BaseTypeEnum.TimeDeposits Then
                                 objDaily.ErrorStr = objDaily.ErrorStr + GetBusinessMessage(BusinessResource.TransResource, "Trn0102") & "|"
                                 Return False

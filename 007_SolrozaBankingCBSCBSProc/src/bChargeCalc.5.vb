@@ -1,7 +1,7 @@
 Option Explicit On
 
 Imports Solroza.Banking.CBS.CBSData
-Imports Solroza.Banking.CBS.iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 
 Partial Public Class bChargeCalc
     Inherits BusinessCommon

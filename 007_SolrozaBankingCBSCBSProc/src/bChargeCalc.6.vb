@@ -5,7 +5,7 @@ Imports Microsoft.VisualBasic.Compatibility
 Imports System.Data.SqlClient
 Imports Solroza.Banking.CBS.CBSData
 Imports Solroza.Banking.CBS.Functions
-Imports Solroza.Banking.CBS.CBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports System.Transactions
 
 Partial Public Class bChargeCalc

@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 
 Imports VB = Microsoft.VisualBasic
-Imports iCBSEnums.Enums
+Imports Solroza.Banking.CBS.Enums
 Imports iCBSData
 
 Partial Public Class bChargeCalc

@@ -28,7 +28,7 @@ Partial Public Class bChargeCalcARS
                 lnBaseTypeAndRA = .gBaseType(pnAcno)
                 ' Receivable-asset accounts get the receivable voucher type, which also keeps them
                 ' out of the transfer validation path below.
-                If lnBaseTypeAndRA = BaseTypeEnums.btReceivableAsset Then
+                If lnBaseTypeAndRA = BaseTypeEnum.btReceivableAsset Then
                     .VoucherType = RAEnums.RAVoucherEnum.rvAccountReceivable
                 Else
                     .VoucherType = VoucherTypesEnum.vtTransfer
@@ -117,7 +117,7 @@ GotoUpdateDaily:
                     ' checked for a balance shortfall, so pRefIsBalShort lets the caller tell a
                     ' short balance apart from other failures.
                     If .Accounts.GetRecord(pnAcno, Nothing, 0, 0, True, True) Then
-                        If .Accounts.BaseType = BaseTypeEnums.btLoans Or .Accounts.BaseType = BaseTypeEnums.btDeposits Or .Accounts.BaseType = BaseTypeEnums.btCashCredit Then
+                        If .Accounts.BaseType = BaseTypeEnum.btLoans Or .Accounts.BaseType = BaseTypeEnum.btDeposits Or .Accounts.BaseType = BaseTypeEnum.btCashCredit Then
                             If Not .IsValidForBalanceShort() Then pRefIsBalShort = True
                         End If
                     End If

@@ -428,7 +428,7 @@ getdef:
                         .OPR = Operator1
                         .EntryNode = NodeID
                         .EntryDate = Now
-                        .InsertUpdateRecord(DataUpdateEnum.AddNew)
+                        .InsertUpdateRecord(DataUpdateEnum.Insert)
                         sChargesApplayAcWithZeroBal = False
                     End With
                 End If

@@ -135,7 +135,7 @@ Partial Public Class bChargeCalcARS
 
                                 ' for folio all the charge entries must be calculated without regarding the period
 
-                                If objchgCalc.DBType = EnumClass.DataBaseTypeEnum.MSSQL Then
+                                If objchgCalc.DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                                     ' The name is made unique by branch and account type; for
                                     ' example, branch 1 with type 20 gives "##tmpForTRNData120".
                                     ' On SQL Server the ## prefix makes it a global temporary
@@ -253,7 +253,7 @@ Partial Public Class bChargeCalcARS
                         Next
                         ' Runs after each branch's accounts, so the next branch starts without
                         ' this table.
-                        If objchgCalc.DBType = EnumClass.DataBaseTypeEnum.MSSQL Then
+                        If objchgCalc.DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                             objchgCalc.DropTempTableExist(mStrTmptable, False)
                         Else
                             objchgCalc.DropTableExist(mStrTmptable, False)

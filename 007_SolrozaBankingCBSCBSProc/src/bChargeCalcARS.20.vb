@@ -5,7 +5,7 @@ Imports Microsoft.VisualBasic
 Imports System.Data
 Imports Microsoft.VisualBasic.ControlChars
 Imports Microsoft.VisualBasic.Conversion
-Imports iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports System.Data.SqlClient
 Imports Solroza.Banking.CBS.CBSData
 Imports CrystalDecisions.CrystalReports.Engine

@@ -1,7 +1,7 @@
 Option Strict Off
 Option Explicit On
 Imports Solroza.Banking.CBS.CBSData
-Imports Solroza.Banking.CBS.CBSEnums
+Imports Solroza.Banking.CBS.Enums
 
 Partial Public Class bChargeCalcARS
     Inherits BusinessCommon

@@ -1,4 +1,4 @@
-Imports Solroza.Banking.CBS.CBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports Solroza.Banking.CBS.CBSData
 Imports System.Data.SqlClient
 
@@ -23,7 +23,7 @@ Partial Public Class bChargeCalcARS
         Try
             ' Only this check runs for Nepal. The day-count branches below are skipped, so the
             ' slab is looked up on a count of 0.
-            If GetBankNature() = enumBankNature.Nepal Then
+            If GetBankNature() = BankNatureEnum.Nepal Then
                 objChangeCal = New dChargeCalc
                 dresult = objChangeCal.getChgCalTypeForNepal(pAcNo)
                 ' With no row the limit stays 0, so any positive pAmt is charged nothing.

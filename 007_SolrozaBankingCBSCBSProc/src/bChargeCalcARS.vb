@@ -3,7 +3,7 @@
 Option Strict Off
 Option Explicit On
 
-Imports ICBSEnums.EnumClass
+Imports Solroza.Banking.CBS.Enums.EnumClass
 Imports Microsoft.VisualBasic.Compatibility
 Imports iCBSComponent.CBSType
 Imports Solroza.Banking.CBS.CBSCommon

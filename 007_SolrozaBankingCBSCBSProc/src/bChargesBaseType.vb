@@ -89,7 +89,7 @@ Public Class bChargesBaseType
                 GetRecord(0)
             End If
             ' Any other mode saves the changes to the row loaded by the last GetRecord.
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.iAdd Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 lNewRow = rsMain.NewRow
                 rsMain.Rows.Add(lNewRow)
             End If

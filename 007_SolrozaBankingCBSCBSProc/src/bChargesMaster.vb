@@ -256,7 +256,7 @@ Public Class bChargesMaster
             End If
             ' The new row is appended, and FillRs then fills row 0. With a freshly loaded
             ' table that has no rows, the appended row is row 0.
-            If UpdateMode = EnumClass.DataUpdateEnum.Adding Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 Dim rowNew As DataRow = rsMain.NewRow()
                 rsMain.Rows.Add(rowNew)
             End If
@@ -264,7 +264,7 @@ Public Class bChargesMaster
             ' rsMain, and FillRs then overwrites that same row with the property values. If
             ' the two calls were swapped, every old value would equal its new value and no
             ' history would be written.
-            If Not rsMain Is Nothing And UpdateMode = EnumClass.DataUpdateEnum.Edit Then
+            If Not rsMain Is Nothing And UpdateMode = EnumClass.DataUpdateEnum.Update Then
                 RecordChanges()
             End If
             FillRs()
@@ -272,7 +272,7 @@ Public Class bChargesMaster
 
             ' A new charge gets one history entry for ChargesNo, rather than the per-field
             ' entries that RecordChanges writes for edits.
-            If UpdateMode = EnumClass.DataUpdateEnum.Adding Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ADDChangeHistory(9999, "ChargesMaster", "ChargesNo", ChargesNo, "New ChargesNo " & ChargesNo, ChargesNo, 0, LastCorrectionOpr, LastCorrectionOpr, 1, CorrectedNode, ChargesNo, 0, Nothing, Nothing, 0)
             End If
 
@@ -406,14 +406,14 @@ Public Class bChargesMaster
                 IsAuthorised = 1
                 Supervisor = pnSpr
 
-                If pntPassReject = EnumClass.TransactionPassRejectEnum.Passed Then
+                If pntPassReject = EnumClass.TransactionPassRejectEnum.Pass Then
                     Status = 1
-                    If InsertUpdateRecord(EnumClass.DataUpdateEnum.Edit) Then
+                    If InsertUpdateRecord(EnumClass.DataUpdateEnum.Update) Then
                         bRetVal = True
                     End If
-                ElseIf pntPassReject = EnumClass.TransactionPassRejectEnum.Rejected Then
+                ElseIf pntPassReject = EnumClass.TransactionPassRejectEnum.Reject Then
                     Status = 9
-                    If InsertUpdateRecord(EnumClass.DataUpdateEnum.Edit) Then
+                    If InsertUpdateRecord(EnumClass.DataUpdateEnum.Update) Then
                         bRetVal = True
                     End If
                 End If

@@ -284,7 +284,7 @@ Public Class bChargesReversal
             If IsNothing(rsMain) Then
                 rsMain = New DataTable
             End If
-            If UpDateMode = EnumClass.DataUpdateEnum.AddNew Then
+            If UpDateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' The result is not checked. When no row has key 0, strError is still set, and the
                 ' table left in rsMain supplies the columns for the new row.
                 GetRecord(0)

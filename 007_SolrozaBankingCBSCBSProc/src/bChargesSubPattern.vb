@@ -296,7 +296,7 @@ Public ErrorStr As String
             ds = New CBSData.dChargesSubPattern
 
             With rsMain
-                If UpdateMode = DataUpdateEnum.AddFlag Then
+                If UpdateMode = DataUpdateEnum.Insert Then
                     ' A duplicate key returns False and appends the message to ErrorStr without
                     ' touching rsMain.
                     If IsExisting(PatternNo, SubPatternNo) Then
@@ -315,7 +315,7 @@ Public ErrorStr As String
                         rsMain.Rows.Add(dRow)
                     End If
                 End If
-                If Not rsMain Is Nothing And UpdateMode = EnumClass.DataUpdateEnum.ModifyFlag Then
+                If Not rsMain Is Nothing And UpdateMode = EnumClass.DataUpdateEnum.Update Then
                     ' This must run before FillRs. It compares the row as loaded with the edited
                     ' properties, and FillRs overwrites that row.
                     Call RecordChanges()
@@ -325,7 +325,7 @@ Public ErrorStr As String
                 ' Reload so the properties match the row as saved. Fields cleared to null read
                 ' back as 0 or empty, and Auto is taken from the row.
                 Call FillProperties()
-                If UpdateMode = DataUpdateEnum.AddFlag Then
+                If UpdateMode = DataUpdateEnum.Insert Then
                     ' Uses the same branch code as RecordChanges. The add is logged as one entry
                     ' under the Auto value read back after the save.
                     Call ADDChangeHistory(9999, "ChargesSubPattern", "Auto", Auto, "New Sub Pattern " & Auto, Auto, 0, LastCorrectionOpr, LastCorrectionOpr, 1, CorrectedNode, Auto, 0, Nothing, Nothing, 0)
@@ -365,14 +365,14 @@ Public ErrorStr As String
                 ' above have already been changed in memory.
                 If pntPassReject = EnumClass.TransactionPassRejectEnum.Pass Then
                     Status = 1
-                    If InsertUpdateRecord(DataUpdateEnum.ModifyFlag) = False Then
+                    If InsertUpdateRecord(DataUpdateEnum.Update) = False Then
                         Exit Function
                     Else
                         PassReject = True
                     End If
                 ElseIf pntPassReject = EnumClass.TransactionPassRejectEnum.Reject Then
                     Status = 9
-                    If InsertUpdateRecord(DataUpdateEnum.ModifyFlag) = True Then
+                    If InsertUpdateRecord(DataUpdateEnum.Update) = True Then
                         PassReject = True
                     End If
                 End If

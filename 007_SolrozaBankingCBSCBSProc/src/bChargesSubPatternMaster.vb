@@ -99,7 +99,7 @@ Public Class bChargesSubPatternMaster : Inherits BusinessCommon
 				GetRecord(CShort(chgSubPatId))
 			End If
 			
-			If UpdateMode = EnumClass.DataUpdateEnum.NewDataMode Then
+			If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
 				drNew = rsMain.NewRow
 				rsMain.Rows.Add(drNew)
 			End If

@@ -156,7 +156,7 @@ Public Class bChargesSubPatternSTaxMst
         Try
             rsData = New dChargesSubPatternSTaxMst
 
-            If rsMain Is Nothing Or (UpdateMode = DataUpdateEnum.enuInsert) Then
+            If rsMain Is Nothing Or (UpdateMode = DataUpdateEnum.Insert) Then
                 rsMain = New DataTable
                 ' Replaces rsMain with what the data layer returns for this pattern number and an
                 ' empty sub-pattern. FillRs needs that table's columns. If a row comes back,
@@ -164,7 +164,7 @@ Public Class bChargesSubPatternSTaxMst
                 GetRecord(mvarChargesPatNo, "")
             End If
 
-            If UpdateMode = DataUpdateEnum.enuInsert Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 Dim pRow As DataRow = rsMain.NewRow
 
                 rsMain.Rows.Add(pRow)
@@ -172,7 +172,7 @@ Public Class bChargesSubPatternSTaxMst
             ' RecordChanges must run before FillRs. It reads the old values still held in
             ' rsMain.Rows(0), and FillRs then overwrites them with the current properties. In the
             ' other order, old and new would match and no history would be written.
-            If Not (rsMain Is Nothing) And (UpdateMode = DataUpdateEnum.enuUpdate) Then
+            If Not (rsMain Is Nothing) And (UpdateMode = DataUpdateEnum.Update) Then
                 RecordChanges()
             End If
             FillRs()
@@ -180,7 +180,7 @@ Public Class bChargesSubPatternSTaxMst
 
             ' An insert writes a single history entry keyed by the pattern number, after the save.
             ' Per-field old/new entries are written only for updates.
-            If UpdateMode = DataUpdateEnum.enuInsert Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ADDChangeHistory(9999, "ChargesSubPatternSTaxMst", "ChargesPatNo", _
                         ChargesPatNo, "New ChargesPatNo " & ChargesPatNo, ChargesPatNo, _
                         0, LastCorrectionOpr, LastCorrectionOpr, 1, CorrectedNode, ChargesPatNo)

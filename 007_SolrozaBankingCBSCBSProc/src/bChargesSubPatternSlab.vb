@@ -401,7 +401,7 @@ Public Class bChargesSubPatternSlab : Inherits BusinessCommon
             ' AutoNo is fetched even in update mode. Rows get AutoNo() plus their index: if AutoNo
             ' returns 40, three rows get 40, 41 and 42.
             Dim nextAutoNo As Int32 = AutoNo()
-            If UpdateMode = DataUpdateEnum.NewDataMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable()
                 ' In new mode the base table is whatever rows are returned for pattern "999" and
                 ' sub-pattern "999"; those rows are saved along with the new ones.
@@ -467,17 +467,17 @@ Public Class bChargesSubPatternSlab : Inherits BusinessCommon
                     .Supervisor = pnSpr
                     .AuthorisationDate = datWorkingDate
 
-                    If pntPassReject = EnumClass.TransactionPassRejectEnum.Passed Then
+                    If pntPassReject = EnumClass.TransactionPassRejectEnum.Pass Then
                         .Status = EnumClass.ModuleStatusEnum.Authorised
                         ' dtUpdateAuthParam has no rows, so this save adds no rows and passes
                         ' rsMain as GetRecord loaded it. The properties set above are not copied
                         ' into rsMain here.
-                        If .InsertUpdateRecord(DataUpdateEnum.UpdateDataMode, dtUpdateAuthParam) = True Then
+                        If .InsertUpdateRecord(DataUpdateEnum.Update, dtUpdateAuthParam) = True Then
                             Return True
                         End If
-                    ElseIf pntPassReject = EnumClass.TransactionPassRejectEnum.Rejected Then
+                    ElseIf pntPassReject = EnumClass.TransactionPassRejectEnum.Reject Then
                         .Status = EnumClass.ModuleStatusEnum.Rejected
-                        If .InsertUpdateRecord(DataUpdateEnum.UpdateDataMode, dtUpdateAuthParam) = True Then
+                        If .InsertUpdateRecord(DataUpdateEnum.Update, dtUpdateAuthParam) = True Then
                             Return True
                         End If
                     End If

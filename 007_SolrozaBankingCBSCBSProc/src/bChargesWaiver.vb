@@ -173,7 +173,7 @@ Public Class bChargesWaiver
             rsData = New dChargesWaiver
             Dim pRow As DataRow
 
-            If rsMain Is Nothing Or (UpdateMode = DataUpdateEnum.enuInsert) Then
+            If rsMain Is Nothing Or (UpdateMode = DataUpdateEnum.Insert) Then
                 rsMain = New DataTable
                 ' Loads rsMain with AutoID 0 so the table has the columns FillRs writes. The new
                 ' row added next is the one that is saved.

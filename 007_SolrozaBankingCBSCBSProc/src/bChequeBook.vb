@@ -427,7 +427,7 @@ Public Class bChequeBook
             ErrorStr = ""
             db = New CBSData.dChequeBook
 
-            If rsMain Is Nothing Or UpdateMode = CBS.Enums.EnumClass.DataUpdateEnum.dbAddNew Then
+            If rsMain Is Nothing Or UpdateMode = CBS.Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
             End If
             ' Without a working date nothing is saved and the method returns False. The second
@@ -439,7 +439,7 @@ Public Class bChequeBook
                 Result = False
             Else
 
-                If UpdateMode = CBS.Enums.EnumClass.DataUpdateEnum.dbAddNew Then
+                If UpdateMode = CBS.Enums.EnumClass.DataUpdateEnum.Insert Then
 
                     ' This call swaps rsMain for the table returned by the data layer, so NewRow
                     ' below gets that table's columns; it must come before NewRow. Properties are
@@ -529,7 +529,7 @@ Public Class bChequeBook
                                         .Status = 0
                                         .Authorised = 1
 
-                                        Call .InsertUpdateRecord(CBS.Enums.EnumClass.DataUpdateEnum.dbAddNew)
+                                        Call .InsertUpdateRecord(CBS.Enums.EnumClass.DataUpdateEnum.Insert)
 
                                     End With
                                     ' The history record above takes its values from the
@@ -794,7 +794,7 @@ Public Class bChequeBook
                 ' The approval date is the branch working date, not the system clock.
                 RefDate = FetchWorkingDate(BranchID)
 
-                If InsertUpdateRecord(CBS.Enums.EnumClass.DataUpdateEnum.dbEdit) = True Then
+                If InsertUpdateRecord(CBS.Enums.EnumClass.DataUpdateEnum.Update) = True Then
                     Pass = True
                 End If
             End If
@@ -822,7 +822,7 @@ Public Class bChequeBook
                 RefSupervisor = lngSupervisor
                 'Refsupervisor is same as issuedsupervisor
                 IssuedSupervisor = lngSupervisor
-                If InsertUpdateRecord(CBS.Enums.EnumClass.DataUpdateEnum.dbEdit) = True Then
+                If InsertUpdateRecord(CBS.Enums.EnumClass.DataUpdateEnum.Update) = True Then
                     Reject = True
 
                 End If

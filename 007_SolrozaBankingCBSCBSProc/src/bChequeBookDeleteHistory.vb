@@ -275,14 +275,14 @@ Public Class bChequeBookDeleteHistory
             Dim rsNew As DataRow
             ' GetRecord(0) swaps rsMain for the table the data layer returns for key 0, which
             ' gives FillRs its columns. The New DataTable above is discarded.
-            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.AddNew Then
+            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord(0)
             End If
 
 
             ' The row must be added only after GetRecord(0), because that call replaces rsMain.
-            If UpdateMode = EnumClass.DataUpdateEnum.AddNew Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 rsNew = rsMain.NewRow
                 rsMain.Rows.Add(rsNew)
             End If

@@ -184,7 +184,7 @@ Public Class bChequeBookIndentPara
 
         Try
             objData = New dChequeBookIndentPara()
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Add Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable()
                 ' Loads the result for these -1 keys to get the column layout; Nothing passes
                 ' 0 for the grade. The call must return no row. Otherwise FillProperties would

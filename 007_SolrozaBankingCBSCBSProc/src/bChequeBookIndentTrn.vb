@@ -310,7 +310,7 @@ Partial Public Class bChequeBookIndentTrn
             objData = New dChequeBookIndentTrn()
             ' With no table loaded, or in Add mode, a fresh row is built. Otherwise row 0 of
             ' the last loaded record is overwritten and saved.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Add Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable()
                 ' This replaces the table just created with the result for key -1, which
                 ' supplies the column layout. The key must match no record. A returned row
@@ -389,7 +389,7 @@ Partial Public Class bChequeBookIndentTrn
 
                         ' Add mode always starts a new row, even if this instance had a record
                         ' loaded.
-                        Me.InsertUpdateRecord(DataUpdateEnum.Add)
+                        Me.InsertUpdateRecord(DataUpdateEnum.Insert)
                     End If
                 End If
             End If

@@ -335,7 +335,7 @@ Public Class bChequeBookNotAllowAcMst
                 rsMain = New DataTable
             End If
 
-            If UpdateMode = DataUpdateEnum.Append Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' Reloads rsMain for AutoNo 0 so the appended row takes the data layer's columns.
                 ' The False result is ignored. FillRS writes only Rows(0), so this relies on that
                 ' lookup returning no rows.
@@ -383,7 +383,7 @@ Public Class bChequeBookNotAllowAcMst
             Me.Authorised = 0
             Me.Status = 0
 
-            Return InsertUpdateRecord(DataUpdateEnum.Append)
+            Return InsertUpdateRecord(DataUpdateEnum.Insert)
 
         Catch ex As Exception
             Throw VSTLError(ex, "Mark", gModuleName)

@@ -388,7 +388,7 @@ Public Class bChequeBookRequest
             End If
 
             'Add a new Record to the Recordset in case of Insertmode
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.enumInsert Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' The new row is appended after any rows already loaded. FillRs fills Rows(0), so
                 ' the appended row is the one filled only when the table was empty before.
                 NewRow = rsMain.NewRow()

@@ -451,7 +451,7 @@ Public Class bChequeBookStockTrnHO
 				
 				' The branch queue entry is written before the stock rows are marked. It stays
 				' even when no stock rows match.
-				blnSuccess = .InsertUpdateRecord(iBizEnums.EnumClass.DataUpdateEnum.Add_Renamed)
+				blnSuccess = .InsertUpdateRecord(iBizEnums.EnumClass.DataUpdateEnum.Insert)
 			End With
 			'-----------------------------------------------------
 			rsList = bData.GetListToMarkBranch(BranchCode, Pages, Series, StartPage, lngNoOfBooks, 0, False, CurrencyCode, blnIsBrRequired)
@@ -595,10 +595,10 @@ Public Class bChequeBookStockTrnHO
 						
 						'update or insert
 						If blnSuccess Then
-							blnSuccess = bChqBkSmmry.InsertUpdateRecord(iBizEnums.EnumClass.DataUpdateEnum.Update_Renamed)
+							blnSuccess = bChqBkSmmry.InsertUpdateRecord(iBizEnums.EnumClass.DataUpdateEnum.Update)
 						Else
 							bChqBkSmmry.BranchCode = iBrCode
-							blnSuccess = bChqBkSmmry.InsertUpdateRecord(iBizEnums.EnumClass.DataUpdateEnum.Add_Renamed)
+							blnSuccess = bChqBkSmmry.InsertUpdateRecord(iBizEnums.EnumClass.DataUpdateEnum.Insert)
 						End If
 					End If
 				End If
@@ -657,7 +657,7 @@ Public Class bChequeBookStockTrnHO
 				.ChequeType = ChequeType
 				.ChequeValidity = ChequeValidity
 				
-				blnSuccess = .InsertUpdateRecord(iBizEnums.EnumClass.DataUpdateEnum.Add_Renamed)
+				blnSuccess = .InsertUpdateRecord(iBizEnums.EnumClass.DataUpdateEnum.Insert)
 				
 				' Books leave the branch summary count as soon as they are queued for a customer.
 				' A rejection in PassRejectForCustomerDespatch adds the same count back.
@@ -796,7 +796,7 @@ Public Class bChequeBookStockTrnHO
 							' issues made from HO.
 							bchqBook.LoggedInBranch = CSTHOBRCODE
 							bchqBook.ChequeType = IIf(IsDBNull(rDRow.Item("ChequeType")), 0, rDRow.Item("ChequeType"))
-							blnSucceed = bchqBook.InsertUpdateRecord(iBizEnums.EnumClass.DataUpdateEnum.Add_Renamed)
+							blnSucceed = bchqBook.InsertUpdateRecord(iBizEnums.EnumClass.DataUpdateEnum.Insert)
 							' ChequeNumber comes from this running counter, not from the row, so
 							' each book starts where the previous one ended. With start leaf 101
 							' and 25-page books, three rows get 101, 126 and 151.
@@ -910,7 +910,7 @@ Public Class bChequeBookStockTrnHO
 					.HOInd = intHOInd
 					.IsHOEntry = 1
 					.CurrencyCode = CurrencyCode
-					blnSuccess = .InsertUpdateRecord(iBizEnums.EnumClass.DataUpdateEnum.Add_Renamed)
+					blnSuccess = .InsertUpdateRecord(iBizEnums.EnumClass.DataUpdateEnum.Insert)
 				End With
 				
 				MarkLostAtHOLevel = blnSuccess
@@ -1430,7 +1430,7 @@ Public Class bChequeBookStockTrnHO
 						.OperatorID = lgOpr
 						.Supervisor = lgOpr
 						.TrnType = 15
-						.InsertUpdateRecord(iBizEnums.EnumClass.DataUpdateEnum.Add_Renamed)
+						.InsertUpdateRecord(iBizEnums.EnumClass.DataUpdateEnum.Insert)
 					End With
 					' VoucherGenMsg is overwritten below when the vouchers are posted; only strMsg
 					' is carried into the final text.
@@ -1457,7 +1457,7 @@ Public Class bChequeBookStockTrnHO
 					.Particulars = "Cheque Book Isssue Charges:Acno #" & dblAcNo
 					.VoucherType = iBizEnums.EnumClass.VoucherTypesEnum.CASH_INTEREST_CALC_CHARGES_VOUCHER
 					.VoucherTakenFrom = iBizEnums.EnumClass.ModuleTypesEnum.PostageCharges
-					.InsertUpdateRecord(iBizEnums.EnumClass.DataUpdateEnum.Add_Renamed)
+					.InsertUpdateRecord(iBizEnums.EnumClass.DataUpdateEnum.Insert)
 					VoucherGenMsg = String.Format(CStr(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0264")), .TrnAuto, crChgAmt) & "|"
 					' The same object is reused for the debit leg. TrnAuto is reset to 0 so the
 					' second insert adds a new row. Amount, TrnType, branch, operator and the
@@ -1467,7 +1467,7 @@ Public Class bChequeBookStockTrnHO
 					.CrDr = iBizEnums.EnumClass.TransactionNatureEnum.Dr_Renamed
 					.TrnProcessType = iBizEnums.EnumClass.TransProcessEnum.SchedulerProcess
 					.Particulars = "Cheque Book Issue Charges"
-					.InsertUpdateRecord(iBizEnums.EnumClass.DataUpdateEnum.Add_Renamed)
+					.InsertUpdateRecord(iBizEnums.EnumClass.DataUpdateEnum.Insert)
 					VoucherGenMsg = VoucherGenMsg & String.Format(CStr(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0265")), .TrnAuto, crChgAmt) & "|" & strMsg
 				End With
 				
@@ -1570,7 +1570,7 @@ Public Class bChequeBookStockTrnHO
 					' then writes the zero and empty values as DBNull.
 					If bUnMark_Status Then mvarStatus = 0 : mvarDispatchAuthorised = 0 : mvarDispatchBy = 0 : mvarDispatchDate = System.DBNull.Value : mvarDispatchRegNo = "" : mvarDispatchThru = ""
 				End If
-				blnResult = InsertUpdateRecord(iBizEnums.EnumClass.DataUpdateEnum.Update_Renamed)
+				blnResult = InsertUpdateRecord(iBizEnums.EnumClass.DataUpdateEnum.Update)
 			End If
 		Catch ex As Exception
 			Throw VSTLError(ex, "MarkUnMarkChequeBookDelete", gModuleName)

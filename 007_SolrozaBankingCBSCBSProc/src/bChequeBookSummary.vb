@@ -245,7 +245,7 @@ Public Class bChequeBookSummary
             lClsChequeBkSummary = New CBSData.dChequeBookSummary
             ' Or evaluates both sides, which is harmless here. A MODIFY call with no table loaded
             ' also takes this branch.
-            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.ADD Then
+            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 'We need to create a new recordset if 
                 ' 1) It is not created
                 ' 2) If the calling procedure wants to insert a new record
@@ -317,7 +317,7 @@ Public Class bChequeBookSummary
                         Pages100 = Pages100 + lgNoofBooks
                 End Select
 
-                lblnExists = InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.MODIFY)
+                lblnExists = InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update)
 
             End If
             Return lblnExists

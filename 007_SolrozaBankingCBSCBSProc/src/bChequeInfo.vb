@@ -242,7 +242,7 @@ Public Class bRDOtherDet
         Dim blnSuccessful As Boolean
         Try
 
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.NEW_RECORD Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' The lookup on key zero is done only to give rsMain its columns, and its Boolean
                 ' result is ignored. NewRow and FillRs index columns by name, so the returned
@@ -449,7 +449,7 @@ Public Class bDailyAsciiImpLog
 
             dClass = New Solroza.Banking.CBS.CBSData.dDailyAsciiImpLog
 
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.NEW_RECORD Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord(BranchCode, FileName)
                 rowTemp = rsMain.NewRow

@@ -159,7 +159,7 @@ Public Class bChequePaid
             If rsMain Is Nothing Then
                 rsMain = New DataTable
             End If
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.ADD Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' Fetching with zeros gives rsMain the table's columns, which the new row and
                 ' FillRs need.
                 lblnExists = GetRecord(0, 0)

@@ -155,7 +155,7 @@ Public Class bChequesRecdClgHouse
         Dim cAmount As Decimal
         Try
             Dim dRef As New dChequesRecdClgHouse
-            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.InsertData Then
+            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' Reloads rsMain from the data layer so the new row gets that table's columns; the
                 ' empty DataTable above is replaced. Any row returned for id 0 would run
@@ -174,10 +174,10 @@ Public Class bChequesRecdClgHouse
                 ' with nulls turned back into 0.
                 FillProperties()
 
-                If UpdateMode = EnumClass.DataUpdateEnum.InsertData Then
+                If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
 
                 End If
-                If UpdateMode = EnumClass.DataUpdateEnum.ModifyData Then
+                If UpdateMode = EnumClass.DataUpdateEnum.Update Then
                     ' With ToGenerateGLEntries set, this path only checks that every listed branch
                     ' has an HO account; no vouchers are posted here.
                     If BranchWiseDataDispatched = 1 And ToGenerateGLEntries And BranchDataListForGLEntries <> "" Then

@@ -180,7 +180,7 @@ Public Class bChgAppAcWithZeroBal
             End If
             ' GetRecord(0) is called only to load the table into rsMain. Its Boolean result is
             ' ignored. When no row is found it also sets strError.
-            If UpdateMode = DataUpdateEnum.UpdateDetails Then
+            If UpdateMode = DataUpdateEnum.Update Then
                 GetRecord(0)
                 ' A new row is appended for FillRs to fill. FillRs always writes Rows(0), so this
                 ' only targets the new row when GetRecord(0) returned no rows.

@@ -283,7 +283,7 @@ Public Class bChqBookTrfToHO
             objData = New dChqBookTrfToHO
             ' With no loaded record or in insert mode, the data layer's table for id 0 supplies
             ' the columns, and a row is added so FillRs has a Rows(0) to write into.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.DataMode_Insert Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 Call GetRecord(0)
                 rsMain.Rows.Add(rsMain.NewRow)
@@ -327,7 +327,7 @@ Public Class bChqBookTrfToHO
         Try
             obj = New dChqBookTrfToHO
             PassReject = False
-            If intPassRej = TransactionPassRejectEnum.TransactionPass Then
+            If intPassRej = TransactionPassRejectEnum.Pass Then
                 If pSpr = opr Then
                     ' Returns False with ErrorStr set rather than throwing, so the caller must
                     ' read ErrorStr to show the reason.
@@ -335,11 +335,11 @@ Public Class bChqBookTrfToHO
                     PassReject = False
                     Exit Function
                 End If
-                Call obj.updateForPassReject(TransactionPassRejectEnum.TransactionPass, pBatchid, pSpr, pAuthonode)
+                Call obj.updateForPassReject(TransactionPassRejectEnum.Pass, pBatchid, pSpr, pAuthonode)
                 PassReject = True
             End If
-            If intPassRej = TransactionPassRejectEnum.TransactionReject Then
-                Call obj.updateForPassReject(TransactionPassRejectEnum.TransactionReject, pBatchid, pSpr, pAuthonode)
+            If intPassRej = TransactionPassRejectEnum.Reject Then
+                Call obj.updateForPassReject(TransactionPassRejectEnum.Reject, pBatchid, pSpr, pAuthonode)
                 PassReject = True
             End If
         Catch ex As Exception
@@ -358,17 +358,17 @@ Public Class bChqBookTrfToHO
         Try
             obj = New dChqBookTrfToHO
             PassRejectHOReceive = False
-            If intPassRej = TransactionPassRejectEnum.TransactionPass Then
+            If intPassRej = TransactionPassRejectEnum.Pass Then
                 If pSpr = opr Then
                     ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0244") & "|"   'Both Operator And Authoriser Should Not Be Same
                     PassRejectHOReceive = False
                     Exit Function
                 End If
-                Call obj.updateForPassRejectForHOReturn(TransactionPassRejectEnum.TransactionPass, pBatchid, pSpr, pAuthonode)
+                Call obj.updateForPassRejectForHOReturn(TransactionPassRejectEnum.Pass, pBatchid, pSpr, pAuthonode)
                 PassRejectHOReceive = True
             End If
-            If intPassRej = TransactionPassRejectEnum.TransactionReject Then
-                Call obj.updateForPassRejectForHOReturn(TransactionPassRejectEnum.TransactionReject, pBatchid, pSpr, pAuthonode)
+            If intPassRej = TransactionPassRejectEnum.Reject Then
+                Call obj.updateForPassRejectForHOReturn(TransactionPassRejectEnum.Reject, pBatchid, pSpr, pAuthonode)
                 PassRejectHOReceive = True
             End If
         Catch ex As Exception

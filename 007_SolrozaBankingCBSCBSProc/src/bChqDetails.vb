@@ -796,7 +796,7 @@ Public Class bChqDetails
             ' FillRs writes. Edit mode keeps the table from the last GetRecord, so a prior
             ' GetRecord of the same cheque is expected. "Or" evaluates both tests, which is
             ' harmless here.
-            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.DataUpdateAdd Then
+            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' This lookup uses AutoID 0 to get a table with the cheque columns. Add mode
                 ' relies on it returning no rows. Any row that came back would overwrite the
@@ -804,7 +804,7 @@ Public Class bChqDetails
                 ' that row instead of the new one.
                 Call GetRecord(0, mvarTrnDate, mvarBranchCode)
             End If
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.DataUpdateAdd Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 Dim lDataRow As DataRow
                 lDataRow = rsMain.NewRow
                 rsMain.Rows.Add(lDataRow)
@@ -852,7 +852,7 @@ Public Class bChqDetails
                 End If
                 ' An edit is used because the GetRecord above left the record in rsMain as
                 ' Rows(0). The result is the result of the save.
-                PassReject = InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.DataUpdateEdit)
+                PassReject = InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update)
             End If
         Catch ex As Exception
             Throw VSTLError(ex, "PassReject", gModuleName)

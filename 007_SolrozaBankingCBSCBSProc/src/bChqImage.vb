@@ -122,13 +122,13 @@ Public Class bChqImage
             ' With no table loaded, or for an insert, rsMain is reloaded through GetRecord
             ' with AutoID 0 and the current date and branch. A new row added below takes its
             ' columns from the table that comes back.
-            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.dAdd Then
+            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 Call GetRecord(0, mvarTrnDate, mvarBranchCode)
             End If
 
             'add a record when need to insert
-            If UpdateMode = EnumClass.DataUpdateEnum.dAdd Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 Dim drMain As DataRow
                 drMain = rsMain.NewRow
                 rsMain.Rows.Add(drMain)

@@ -220,12 +220,12 @@ Public Class bChqReturnFromRBI
             ' With no table loaded, or for an insert, rsMain is reloaded through GetRecord
             ' with AutoID 0 and the current return date and branch. A new row added below
             ' takes its columns from the table that comes back.
-            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.dAdd Then
+            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 Call GetRecord(0, mvarReturnDate, mvarBranchCode)
             End If
             'add a record when need to insert
-            If UpdateMode = EnumClass.DataUpdateEnum.dAdd Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 Dim drMain As DataRow
                 drMain = rsMain.NewRow
                 rsMain.Rows.Add(drMain)

@@ -91,7 +91,7 @@ Public Class bCities
     ''' </summary>
     Public LastCorrectionOpr As Integer
     ''' <summary>
-    ''' RecordChanges runs during InsertUpdateRecord only when this equals AcAddEditEnum.AddMode.
+    ''' RecordChanges runs during InsertUpdateRecord only when this equals AcAddEditEnum.Add.
     ''' </summary>
     Public AddEdit As Solroza.Banking.CBS.Enums.EnumClass.AcAddEditEnum
     Public Operator_Renamed As Int32
@@ -773,7 +773,7 @@ Public Class bCities
             ' On add, or when no table is held, rsMain is reset and refilled by a lookup of code
             ' 0. FillRs below always writes to Rows(0), so the table must end up with at least one
             ' row before then.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.dAdd Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord(CShort(0))
             End If
@@ -781,9 +781,9 @@ Public Class bCities
             ' RecordChanges reads the stored values from rsMain.Rows(0), so it has to run before
             ' FillRs overwrites that row with the property values. It also needs a loaded row at
             ' this point, because Rows(0) on an empty table throws.
-            If AddEdit = AcAddEditEnum.AddMode Then RecordChanges()
+            If AddEdit = AcAddEditEnum.Add Then RecordChanges()
 
-            If UpdateMode = DataUpdateEnum.dAdd Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 If CheckDuplicateCity(Code) = True Then
                     Res = False
                     ' A rejected save returns False and leaves the message in ErrorStr, with "|"
@@ -797,7 +797,7 @@ Public Class bCities
             End If
             ' On edit the duplicate check runs only when the code differs from the one GetRecord
             ' loaded, so saving a city under its own code does not match itself.
-            If UpdateMode = DataUpdateEnum.dEdit AndAlso OldCityCode <> Code Then
+            If UpdateMode = DataUpdateEnum.Update AndAlso OldCityCode <> Code Then
                 If CheckDuplicateCity(Code) = True Then
                     Res = False
                     ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0295") & "|"

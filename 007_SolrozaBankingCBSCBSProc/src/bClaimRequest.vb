@@ -319,7 +319,7 @@ Public Class bClaimRequest
 
             ' ClaimDate must hold a date here, because it is converted to DateTime for the lookup.
             ' A DBNull date loaded from a record fails that conversion.
-            If rsMain Is Nothing Or UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.diInsertMode Then
+            If rsMain Is Nothing Or UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' The zero keys are passed only to load the table's columns so a new row can be
                 ' appended. If a stored claim matched them, FillProperties would load that row
@@ -327,7 +327,7 @@ Public Class bClaimRequest
                 GetRecord(0, ClaimDate, 0, 0, Nothing)
             End If
 
-            If UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.diInsertMode Then
+            If UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.Insert Then
                 dr = rsMain.NewRow()
                 rsMain.Rows.Add(dr)
             Else

@@ -272,11 +272,11 @@ Public Class bClearingBanks
             ' A new record reloads rsMain with BankID 0 only to get an empty table with the right
             ' columns. If that query ever returned a row, FillProperties would overwrite the
             ' values the caller has set.
-            If (rsMain Is Nothing) Or (UpdateMode = DataUpdateEnum.NewDataMode) Then
+            If (rsMain Is Nothing) Or (UpdateMode = DataUpdateEnum.Insert) Then
                 rsMain = New DataTable()
                 Call GetRecord(CityCode, 0)
             End If
-            If UpdateMode = DataUpdateEnum.NewDataMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' FillRs writes to Rows(0), so in new mode this added row must be the only one in
                 ' the table.
                 m_Row = rsMain.NewRow
@@ -285,14 +285,14 @@ Public Class bClearingBanks
             ' RecordChanges must run before FillRs. It compares the stored row with the
             ' properties, and once FillRs has copied the properties over, every field would match
             ' and nothing would be logged.
-            If UpdateMode = (DataUpdateEnum.EditDataMode) Then
+            If UpdateMode = (DataUpdateEnum.Update) Then
                 RecordChanges()
             End If
             FillRs()
             r_bok = dp.InsertUpdateRecord(rsMain)
             ' A new record gets one history entry for its code, written after the data-layer save.
             ' Field-by-field entries are written only in edit mode.
-            If UpdateMode = (DataUpdateEnum.NewDataMode) Then
+            If UpdateMode = (DataUpdateEnum.Insert) Then
                 ADDChangeHistory(9999, "ClearingBanks", "Code", Code, "New Code " & Code, Code, 0, Me.CorrectedOpr, Me.CorrectedOpr, 1, Me.CorrectedNode, Code,
                                CityCode, Nothing, Nothing, 0)
             End If

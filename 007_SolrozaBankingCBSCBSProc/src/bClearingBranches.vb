@@ -207,13 +207,13 @@ Public Class bClearingBranches
 			' On insert rsMain is always reloaded through GetRecord(0, 0, 0), and its result is
 			' not checked. Only the table it leaves in rsMain is used, so the row added below
 			' takes that table's columns.
-			If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.enuDAInsert Then
+			If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
 				'Create recordset for first time
 				rsMain = New DataTable
 				'To simplify, get the DB record also here itself
 				GetRecord(0, 0, 0)
 			End If
-			If UpdateMode = DataUpdateEnum.enuDAInsert Then
+			If UpdateMode = DataUpdateEnum.Insert Then
 				rsNew = rsMain.NewRow
 				rsMain.Rows.Add(rsNew)
 			End If
@@ -221,7 +221,7 @@ Public Class bClearingBranches
 			' Must run before FillRs. RecordChanges compares the loaded row with the properties,
 			' and once FillRs has copied the properties in, no difference would be found and
 			' nothing would be logged.
-			If UpdateMode = DataUpdateEnum.enuDAUpdate Then RecordChanges()
+			If UpdateMode = DataUpdateEnum.Update Then RecordChanges()
 
 			'Transfer properties to recordset
 			FillRs()
@@ -232,7 +232,7 @@ Public Class bClearingBranches
 			' Reached whatever the data layer returned, so properties are refreshed and an insert
 			' is logged even when the save reports False. The entry uses Code as refreshed from
 			' rsMain. Updates get no entry here because RecordChanges logged them before the save.
-			If UpdateMode = DataUpdateEnum.enuDAInsert Then
+			If UpdateMode = DataUpdateEnum.Insert Then
 				ADDChangeHistory(9999, "ClearingBranches", "Code", CStr(Code), "New Code " & CStr(Code), Code, 0, _
 				CorrectedOpr, CorrectedOpr, 1, CShort(CorrectedNode), Code, BankCode, Nothing, Nothing, 0)
 			End If

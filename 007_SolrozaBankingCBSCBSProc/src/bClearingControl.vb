@@ -263,7 +263,7 @@ Public Class bClearingControl
 
             ' When the load finds no row, only insert mode supplies the row that FillRs writes to.
             ' An update with no loaded row throws at Rows(0).
-            If UpdateMode = DataUpdateEnum.enuDAInsert Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 rsNew = rsMain.NewRow
                 rsMain.Rows.Add(rsNew)
             End If

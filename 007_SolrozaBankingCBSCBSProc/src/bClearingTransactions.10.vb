@@ -200,7 +200,7 @@ Partial Public Class bClearingTransactions
                 ClgType = intNewClgType
                 ' The return value is overwritten on each update, so it reflects the last record
                 ' written.
-                MarkClearingTypeChange = InsertUpdateRecord(DataUpdateEnum.gUpdate)
+                MarkClearingTypeChange = InsertUpdateRecord(DataUpdateEnum.Update)
             End If
         Next
     End Function
@@ -223,7 +223,7 @@ Partial Public Class bClearingTransactions
                 .TrnDate = vrTrnDate
                 .OperatorID = lgOpr
                 .Remarks = strRemarks
-                .InsertUpdateRecord(DataUpdateEnum.gInsert)
+                .InsertUpdateRecord(DataUpdateEnum.Insert)
             End With
         Catch ex As Exception
             Throw VSTLError(ex, "MarkNarrationRemarks", gModuleName)
@@ -267,12 +267,12 @@ Partial Public Class bClearingTransactions
                                 .ShadowCharges = .ShadowCharges - LoanRecCharges
                                 .ShadowInterest = .ShadowInterest - LoanRecInterest
                                 .ShadowPenal = .ShadowPenal - LoanRecPenal
-                                UpdateTrnLoanDetails = .InsertUpdateRecord(DataUpdateEnum.gUpdate)
+                                UpdateTrnLoanDetails = .InsertUpdateRecord(DataUpdateEnum.Update)
                             End With
                         End If
                         ' The trn loan detail row is inserted even when no loan detail record
                         ' exists for Acno, and its result becomes the return value.
-                        UpdateTrnLoanDetails = .InsertUpdateRecord(DataUpdateEnum.gInsert)
+                        UpdateTrnLoanDetails = .InsertUpdateRecord(DataUpdateEnum.Insert)
                     End If
                 End With
             End If
@@ -297,7 +297,7 @@ Partial Public Class bClearingTransactions
                         .ShadowCharges = .ShadowCharges - LoanRecCharges
                         .ShadowInterest = .ShadowInterest - LoanRecInterest
                         .ShadowPenal = .ShadowPenal - LoanRecPenal
-                        DeleteLoanDetails = .InsertUpdateRecord(DataUpdateEnum.gUpdate)
+                        DeleteLoanDetails = .InsertUpdateRecord(DataUpdateEnum.Update)
                     End With
                 End If
             End If
@@ -525,12 +525,12 @@ Partial Public Class bClearingTransactions
             objLoanDetails = New bLoanDetails
             If objTrnLoanDetails.GetRecord(ValueDate, ValueAuto, BranchCode) Then
                 objTrnLoanDetails.Status = 1
-                If objTrnLoanDetails.InsertUpdateRecord(DataUpdateEnum.gUpdate) Then
+                If objTrnLoanDetails.InsertUpdateRecord(DataUpdateEnum.Update) Then
                     If objLoanDetails.GetRecord(Acno) Then
                         With objLoanDetails
                             ' DueCharges is replaced by ReturnCharges, not added to it.
                             .DueCharges = ReturnCharges
-                            LoanReturnEffects = .InsertUpdateRecord(DataUpdateEnum.gUpdate)
+                            LoanReturnEffects = .InsertUpdateRecord(DataUpdateEnum.Update)
                         End With
                     End If
                 End If

@@ -373,7 +373,7 @@ InvalidStatus:
                         assigned = False
                         Me.ErrorStr = Me.ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0327") & "|"
                     Else
-                        mvarUtilServiceTypeDescr = Me.gStatisticsDescr(spStatictics.STTYUTILTYPE, Me.UtilServiceType)
+                        mvarUtilServiceTypeDescr = Me.gStatisticsDescr(Enums.iEnumClass.spStatictics.STTYUTILTYPE, Me.UtilServiceType)
                     End If
                 End If
 

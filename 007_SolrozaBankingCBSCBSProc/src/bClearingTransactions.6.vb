@@ -77,7 +77,7 @@ Partial Public Class bClearingTransactions
                     Me.ErrorStr = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0344"), Me.TrnAuto)
                 Else
 
-                    If Me.InsertUpdateRecord(DataUpdateEnum.UpdateRecord) = True Then
+                    If Me.InsertUpdateRecord(DataUpdateEnum.Update) = True Then
 
                         'MARK THE FLAG IN RESPECTIVE LOAN ACCOUNT TO AVOID DISBURSEMENT IF TALLY NOT DONE
                         If Me.VoucherType = VoucherTypesEnum.LoanDebit Then
@@ -97,7 +97,7 @@ Partial Public Class bClearingTransactions
                                         .ShadowInterest = .ShadowInterest + LoanRecInterest
 
                                         .ShadowPenal = .ShadowPenal + LoanRecPenal
-                                        blnIsRecUpd = objAcmast.LoanDetails.InsertUpdateRecord(DataUpdateEnum.UpdateRecord)
+                                        blnIsRecUpd = objAcmast.LoanDetails.InsertUpdateRecord(DataUpdateEnum.Update)
                                         blnIsRecUpd = MarkUsedAmountInDisbSchd(1)
                                     End With
 
@@ -171,7 +171,7 @@ Partial Public Class bClearingTransactions
                 Me.CorrectionNode = CurCorrecNode
                 Me.RejectCode = CurRejCode
 
-                If Me.InsertUpdateRecord(DataUpdateEnum.UpdateRecord) = True Then
+                If Me.InsertUpdateRecord(DataUpdateEnum.Update) = True Then
 
                     RejectTrn = True
 
@@ -276,7 +276,7 @@ Partial Public Class bClearingTransactions
 
                                     'METHOD TO INSERT OR UPDATE RECORDS IN DAILY TRANSACTIONS
                                     'FLAG VOUCHER GENERATED FOR PARTICULAR CLEARING TYPE
-                                    blnIsSucceed = .InsertUpdateRecord(DataUpdateEnum.NewRecord)
+                                    blnIsSucceed = .InsertUpdateRecord(DataUpdateEnum.Insert)
                                     If blnIsSucceed = True Then
 
                                         strEventMsg = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0345"), intCnt, vTotClgChg(intCnt), vTotClgAmt(intCnt))
@@ -435,7 +435,7 @@ Partial Public Class bClearingTransactions
                         objDlyPost.TrnProcessType = Enums.EnumClass.TransProcessEnum.ClgMultipleCreditInsert
 
                         'METHOD TO INSERT OR UPDATE RECORDS IN DAILY TRANSACTIONS
-                        If objDlyPost.InsertUpdateRecord(DataUpdateEnum.NewRecord) = True Then
+                        If objDlyPost.InsertUpdateRecord(DataUpdateEnum.Insert) = True Then
 
                             'FLAG VOUCHER GENERATED FOR PARTICULAR CLEARING TYPE
                             blnTranFlag = True
@@ -448,7 +448,7 @@ Partial Public Class bClearingTransactions
 
                                 .Item(intCnt).ValueAuto = objDlyPost.TrnAuto
                                 .Item(intCnt).ValueDate = objDlyPost.TrnDate
-                                blnTranFlag = .Item(intCnt).InsertUpdateRecord(DataUpdateEnum.UpdateRecord)
+                                blnTranFlag = .Item(intCnt).InsertUpdateRecord(DataUpdateEnum.Update)
                                 If blnTranFlag = False Then
                                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0346") & "|"
                                     Exit For

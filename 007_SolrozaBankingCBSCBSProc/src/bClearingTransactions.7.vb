@@ -410,7 +410,7 @@ Partial Public Class bClearingTransactions
                         .CurrencyAmount = CurrencyAmount
                         .CurrencyRate = CurrencyRate
 
-                        .InsertUpdateRecord((DataUpdateEnum.Add))
+                        .InsertUpdateRecord((DataUpdateEnum.Insert))
                     End With
                 End If
 
@@ -510,7 +510,7 @@ Partial Public Class bClearingTransactions
 
                     ' The first failed insert ends the function with False. Debits already added
                     ' by earlier passes of this loop stay in place.
-                    If .InsertUpdateRecord(DataUpdateEnum.Add) = False Then
+                    If .InsertUpdateRecord(DataUpdateEnum.Insert) = False Then
                         DailyInsForPartyDrClgAmt_Return = False
                         Exit Function
                     End If

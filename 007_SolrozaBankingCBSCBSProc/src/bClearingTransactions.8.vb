@@ -67,7 +67,7 @@ Partial Public Class bClearingTransactions
                     .ValueDate = Me.ValueDate
                     .DenominationFlag = wfdcNotTaken
                     .TrnProcessType = Enums.EnumClass.TransProcessEnum.ClgNonCBS
-                    If Not .InsertUpdateRecord(EnumClass.DataUpdateEnum.DailyInsert) Then
+                    If Not .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert) Then
                         DailyInsForPartyDrChgAmt_Return = False
                         Exit For
                     End If
@@ -88,7 +88,7 @@ Partial Public Class bClearingTransactions
                         .ValueDate = DBNull.Value
                         .SystemGenerated = 1
                         .TrnProcessType = Enums.EnumClass.TransProcessEnum.ClgNonCBS
-                        If Not .InsertUpdateRecord(EnumClass.DataUpdateEnum.DailyInsert) Then
+                        If Not .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert) Then
                             DailyInsForPartyDrChgAmt_Return = False
                             Exit For
                         End If
@@ -142,7 +142,7 @@ Partial Public Class bClearingTransactions
                 strEventMsg = String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0357"), lngClgAcc) & "|"
                 RaiseEvent PostCreditEvent(strEventMsg)
                 Exit Function
-            ElseIf objAcc.BaseType <> BaseTypesEnum.Asset Then
+            ElseIf objAcc.BaseType <> BaseTypeEnum.Asset Then
                 strEventMsg = String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0358"), lngClgAcc) & "|"
                 RaiseEvent PostCreditEvent(strEventMsg)
                 Exit Function
@@ -171,7 +171,7 @@ Partial Public Class bClearingTransactions
                 .ClearingDetails.Acno = Me.Acno
                 .ClearingDetails.BranchCode = Me.BranchCode
                 .ClearingDetails.ClearingType = Me.ClgType
-                If Not .InsertUpdateRecord(EnumClass.DataUpdateEnum.DailyInsert) Then
+                If Not .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert) Then
                     DailyInsForGLCrTotalClgAmt_Return = False
                     Exit Function
                 End If
@@ -217,7 +217,7 @@ Partial Public Class bClearingTransactions
             .SystemGenerated = 1
             .DenominationFlag = wfdcNotTaken
             .TrnProcessType = Enums.EnumClass.TransProcessEnum.ClgNonCBS
-            If Not .InsertUpdateRecord(EnumClass.DataUpdateEnum.DailyInsert) Then
+            If Not .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert) Then
                 DailyInsForPLCrTotalChgAmt_Return = False
                 ' This skips the success event, and the result is False.
                 GoTo ExitPart
@@ -298,7 +298,7 @@ ErrPart:
                 dblAmount += Me.ObjMultipleChq.Item(ctr).Amount
             Next
             TotalCheques = Me.ObjMultipleChq.Count
-            InsertUpdateForMultipleCheques = Me.InsertUpdateForMultipleCheques(EnumClass.DataUpdateEnum.DailyInsert)
+            InsertUpdateForMultipleCheques = Me.InsertUpdateForMultipleCheques(EnumClass.DataUpdateEnum.Insert)
             If InsertUpdateForMultipleCheques Then
 
                 ' Every row returned is stamped with the same total and count before the batch is
@@ -357,9 +357,9 @@ ErrPart:
 
                 Me.AuthorisationNode = AuthorisationNode
                 blnSamePassingUsr = False
-                If OptionForAutho = EnumClass.TransactionPassRejectEnum.FOR_PASS Then
+                If OptionForAutho = EnumClass.TransactionPassRejectEnum.Pass Then
                     PassTrnGlobally = PassTrn(lgrnAuto, AccNo, dblAcNo, True)
-                ElseIf OptionForAutho = EnumClass.TransactionPassRejectEnum.FOR_REJECT Then
+                ElseIf OptionForAutho = EnumClass.TransactionPassRejectEnum.Reject Then
                     PassTrnGlobally = RejectTrn(lgrnAuto, AccNo, dblAcNo)
                 End If
 
@@ -370,12 +370,12 @@ ErrPart:
                     strEventMsg = ErrorStr & String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0362"), AccNo) & "|"
                     RaiseEvent PostCreditEvent(strEventMsg)
                 End If
-                If OptionForAutho = TransactionPassRejectEnum.FOR_REJECT And PassTrnGlobally Then
+                If OptionForAutho = TransactionPassRejectEnum.Reject And PassTrnGlobally Then
                     strEventMsg = String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0363"), AccNo)
                     RaiseEvent PostCreditEvent(strEventMsg)
                 End If
 
-                If PassTrnGlobally And OptionForAutho = TransactionPassRejectEnum.FOR_PASS Then
+                If PassTrnGlobally And OptionForAutho = TransactionPassRejectEnum.Pass Then
                     strEventMsg = String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0364"), AccNo)
                     RaiseEvent PostCreditEvent(strEventMsg)
                 End If

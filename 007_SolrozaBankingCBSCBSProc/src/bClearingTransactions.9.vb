@@ -116,7 +116,7 @@ Partial Public Class bClearingTransactions
                             .Operator_Renamed = iUser
                             ' The lot master row must be inserted first, because its new Auto
                             ' becomes the LotNo stamped on every entry below.
-                            blnOK = .InsertUpdateRecord(DataUpdateEnum.AddNew)
+                            blnOK = .InsertUpdateRecord(DataUpdateEnum.Insert)
                             NewLotNo = .Auto_Renamed
                             NotifyMessage = NotifyMessage & String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0366"), CObj(NewLotNo), CObj(cLotData.Rows.Count)) & "|"
 
@@ -226,7 +226,7 @@ Partial Public Class bClearingTransactions
 
                     If intPst_Cr = ClearingPostCreditEnum.Post_by_Dr Then
 
-                        If dCities.PostingByServiceBr = YesNoEnum.Yes_ Then
+                        If dCities.PostingByServiceBr = YesNoEnum.Yes Then
 
                             ' When the city requires posting by the service branch, only the nodal
                             ' branch may post. Any other branch gets Msg0367.
@@ -245,7 +245,7 @@ Partial Public Class bClearingTransactions
                     End If
 
                     If intPst_Cr = ClearingPostCreditEnum.Post_by_Cr Then
-                        If dCities.CreditByServiceBr = YesNoEnum.Yes_ Then
+                        If dCities.CreditByServiceBr = YesNoEnum.Yes Then
                             ' Same rule for credit posting, with Msg0368.
                             If lngNodalBrCode <> lgBranchId Then
                                 ProceedForPosting_Cr = False
@@ -416,7 +416,7 @@ Partial Public Class bClearingTransactions
                 Acno = Val(Mid(VarRowData(i), 1, 13))
                 BranchCode = lgBranchId
                 TrnDate = dateWorkingDate
-                CrDr = (CrDrEnum.Cr_)
+                CrDr = (CrDrEnum.Credit)
                 ClgType = intClgTp
                 Particulars = "O/w Clg Through File"
                 TrnType = (ClgTransTypeEnum.Unposted)
@@ -489,7 +489,7 @@ Partial Public Class bClearingTransactions
                 BranchCode = lgBranchId
                 TrnDate = dateWorkingDate
                 ClgType = intClgTp
-                CrDr = (CrDrEnum.Cr_)
+                CrDr = (CrDrEnum.Credit)
                 TrnType = (ClgTransTypeEnum.Unposted)
                 Amount = CDec(varValdData(2))
                 ChequeDate = varValdData(1)
@@ -506,9 +506,9 @@ Partial Public Class bClearingTransactions
                 EntryNode = lgEntryNode
                 AuthorisationNode = lgEntryNode
                 AuthorisationTime = Now
-                Authorised = (YesNoEnum.Yes_)
+                Authorised = (YesNoEnum.Yes)
 
-                blnRtnOk = InsertUpdateRecord(DataUpdateEnum.AddNew)
+                blnRtnOk = InsertUpdateRecord(DataUpdateEnum.Insert)
 
                 ' A failed insert only suppresses its event. The loop continues and the method
                 ' still returns True.

@@ -151,7 +151,7 @@ Public Class bClientFollowUpMst
             If IsNothing(rsMain) Then
                 rsMain = New DataTable
             End If
-            If UpDateMode = Enums.EnumClass.DataUpdateEnum.InsertAsNew Then
+            If UpDateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' Only the table this leaves in rsMain is wanted. Insert relies on key 0 matching
                 ' no row, so the added row becomes row 0 and FillRs writes the caller's values
                 ' into it. If a row were found, FillProperties would first copy it over those

@@ -294,7 +294,7 @@ Public Class bClientQueryMst
             If IsNothing(rsMain) Then
                 rsMain = New DataTable
             End If
-            If UpDateMode = Enums.EnumClass.DataUpdateEnum.InsertAsNew Then
+            If UpDateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' Only the table this leaves in rsMain is wanted. Insert relies on key 0 matching
                 ' no row, so the added row becomes row 0 and FillRs fills it with the caller's
                 ' values. If a row were found, FillProperties would first overwrite those values

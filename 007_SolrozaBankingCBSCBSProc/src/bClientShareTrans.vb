@@ -346,10 +346,10 @@ Public Class bClientShareTrans
             DbClass = New dClientShareTrans
             ' On the NewRecord path rsMain is replaced by GetRecord below, so this empty table is
             ' only a placeholder.
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.NewRecord AndAlso rsMain Is Nothing Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert AndAlso rsMain Is Nothing Then
                 rsMain = New DataTable
             End If
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.NewRecord Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' This relies on no row coming back for Auto 0. Then the caller's property values
                 ' are kept, and the row added below is Rows(0), which FillRs fills. If a row did
                 ' come back, FillProperties would overwrite those values first.
@@ -484,7 +484,7 @@ Public Class bClientShareTrans
                     ' Only the posting pass inserts. The validation pass reports through IsValid
                     ' and ErrorStr instead.
                     If blnFirst = True Then
-                        Call .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.NewRecord)
+                        Call .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert)
                         ' The first insert hands back the batch number and scroll id. The parking
                         ' and brokerage entries that follow are stamped with them, so all legs of
                         ' one trade share a batch and scroll.
@@ -521,7 +521,7 @@ Public Class bClientShareTrans
                     .TDBatchNumber = intTDBatchNo
                     .ScrollID = intScrollId
                     If blnFirst = True Then
-                        Call .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.NewRecord)
+                        Call .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert)
                     Else
                         If Not .IsValid Then
                             sError = "Exchange Account - " & .ErrorStr
@@ -551,7 +551,7 @@ Public Class bClientShareTrans
                         ' The brokerage leg is written last, so a successful posting always ends
                         ' here.
                         If blnFirst = True Then
-                            Call .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.NewRecord)
+                            Call .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert)
                             blnProcessOK = True
                             Exit Do
                         Else
@@ -654,7 +654,7 @@ Public Class bClientShareTrans
                     .ScrollID = intScrollId
                     .ChequeDate = gWorkingDateOfHO
                     If blnFirst = True Then
-                        Call .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.NewRecord)
+                        Call .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert)
                         ' The batch number and scroll id from the party leg are reused for the
                         ' parking and brokerage legs below.
                         intTDBatchNo = .TDBatchNumber
@@ -687,7 +687,7 @@ Public Class bClientShareTrans
                     .TDBatchNumber = intTDBatchNo
                     .ScrollID = intScrollId
                     If blnFirst = True Then
-                        Call .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.NewRecord)
+                        Call .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert)
                     Else
                         If Not .IsValid Then
                             sError = "Exchange Account - " & .ErrorStr
@@ -714,7 +714,7 @@ Public Class bClientShareTrans
                         .TDBatchNumber = intTDBatchNo
                         .ScrollID = intScrollId
                         If blnFirst = True Then
-                            Call .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.NewRecord)
+                            Call .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert)
                             blnProcessOK = True
                             Exit Do
                         Else

@@ -215,12 +215,12 @@ Public Class bClientShareTransDet
         Dim objData As New dClientShareTransDet
         Try
             objData = New dClientShareTransDet
-            If UpdateMode = EnumClass.DataUpdateEnum.Add Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 If rsMain Is Nothing Then
                     rsMain = New DataTable()
                 End If
             End If
-            If UpdateMode = EnumClass.DataUpdateEnum.Add Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' rsMain is swapped for the table the data layer returns for number 0, so the
                 ' new row gets that table's columns. The empty table created above has none.
                 ' The added row is Rows(0), which FillRs writes, only if that table comes back

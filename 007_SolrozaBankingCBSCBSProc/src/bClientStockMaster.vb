@@ -485,12 +485,12 @@ Public Class bClientStockMaster
 
             iDataClass = New dClientStockMaster
 
-            If UpdateMode = DataUpdateEnum.NewDataMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 If rsMain Is Nothing Then
                     rsMain = New System.Data.DataTable
                 End If
             End If
-            If UpdateMode = DataUpdateEnum.NewDataMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' GetRecord(0) replaces rsMain with the data layer's table, so the new row gets
                 ' that table's columns. FillRs writes to Rows(0), so the added row is the one
                 ' filled only when this table comes back empty.

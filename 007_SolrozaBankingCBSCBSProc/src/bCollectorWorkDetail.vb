@@ -205,7 +205,7 @@ Public Class bCollectorWorkDetail
             Dim dAcMast As New Solroza.Banking.CBS.CBSData.dCollectorWorkDetail
             If rsMain Is Nothing Then rsMain = New DataTable
 
-            If UpdateMode = DataUpdateEnum.AddMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' Looking up key 0 gives rsMain the table's columns, so NewRow has a schema to
                 ' build from. FillRs writes row 0, so the added row is the one saved only when
                 ' this lookup returns no rows. When the lookup finds nothing it sets message

@@ -240,11 +240,11 @@ Public Class bCommBranchInWard
         Dim blnVal As Boolean
         Try
             db = New CBSData.dCommBranchInWard
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.NewRecord Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 If rsMain Is Nothing Then rsMain = New DataTable()
             End If
 
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.NewRecord Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' Loads the column layout that NewRow needs, since FillRs writes by column name.
                 ' Key 0 is expected to return no rows. If it did return one, FillProperties would
                 ' replace the values already set on this object before FillRs writes them.
@@ -360,7 +360,7 @@ Public Class bCommBranchInWard
                 Call UpdateBRStockDetail(BranchCode, CommemoCode, NoOfUnits)
                 Call GenerateCommemoStockBranchInWardVoucher(pBrCode, dblCrAcNo, dblDrAcNo, pSpr, pTerminal, pAmt)
 
-                If InsertUpdateRecord(DataUpdateEnum.AuthRecord) Then
+                If InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord) Then
                     Pass = True
                     Exit Function
                 Else
@@ -394,7 +394,7 @@ Public Class bCommBranchInWard
                 AuthoTime = Now
                 AuthoNode = pTerminal
                 Status = 9
-                If InsertUpdateRecord(DataUpdateEnum.AuthRecord) Then
+                If InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord) Then
                     Reject = True
                     Exit Function
                 Else
@@ -424,7 +424,7 @@ Public Class bCommBranchInWard
                     .BranchCode = lgBranchId
                     .Issue = .Issue + pAmt
                     .Balance = .Balance - pAmt
-                    .InsertUpdateRecord(DataUpdateEnum.AuthRecord)
+                    .InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord)
                 End If
 
             End With
@@ -447,13 +447,13 @@ Public Class bCommBranchInWard
                     .BranchCode = lgBranchId
                     .Received = .Received + pAmt
                     .Balance = .Balance + pAmt
-                    .InsertUpdateRecord(DataUpdateEnum.AuthRecord)
+                    .InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord)
                 Else
                     .CommemoCode = pCode
                     .BranchCode = lgBranchId
                     .Received = pAmt
                     .Balance = pAmt
-                    .InsertUpdateRecord(DataUpdateEnum.NewRecord)
+                    .InsertUpdateRecord(DataUpdateEnum.Insert)
                 End If
             End With
             Return True
@@ -500,7 +500,7 @@ Public Class bCommBranchInWard
                     .TDBatchNumber = 0
 
                     .Auto = 0
-                    .InsertUpdateRecord(DataUpdateEnum.NewRecord)
+                    .InsertUpdateRecord(DataUpdateEnum.Insert)
 
                     ' VoucherGenMsg is only ever appended to in this class, so messages build up
                     ' across calls on the same instance. Each message is formatted with the new
@@ -538,7 +538,7 @@ Public Class bCommBranchInWard
                     .TDBatchNumber = lgTDBatchNo
                     .Auto = 0
 
-                    .InsertUpdateRecord(DataUpdateEnum.NewRecord)
+                    .InsertUpdateRecord(DataUpdateEnum.Insert)
 
                     VoucherGenMsg = VoucherGenMsg & (String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0265"), .TrnAuto, pAmt)) & "|"
                 End With
@@ -594,7 +594,7 @@ Public Class bCommBranchInWard
                 Call UpdateTellerBrStockDetail(BranchCode, CommemoCode, NoOfUnits, pTellerCode)
                 Call GenerateCommemoStockIssueToBranchVoucher(BranchCode, dblCrAcNo, dblDrAcNo, pSpr, pTerminal, pAmt)
 
-                If InsertUpdateRecord(DataUpdateEnum.AuthRecord) Then
+                If InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord) Then
                     PassTeller = True
                     Exit Function
                 Else
@@ -624,7 +624,7 @@ Public Class bCommBranchInWard
                     .BranchCode = lgBranchId
                     .Issue = .Issue + pAmt
                     .Balance = .Balance - pAmt
-                    .InsertUpdateRecord(DataUpdateEnum.AuthRecord)
+                    .InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord)
                 End If
             End With
             Return True
@@ -686,7 +686,7 @@ Public Class bCommBranchInWard
                     .TDBatchNumber = 0
 
                     .Auto = 0
-                    .InsertUpdateRecord(DataUpdateEnum.NewRecord)
+                    .InsertUpdateRecord(DataUpdateEnum.Insert)
 
                     VoucherGenMsg = VoucherGenMsg & (String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0265"), .TrnAuto, pAmt)) & "|"
 
@@ -721,7 +721,7 @@ Public Class bCommBranchInWard
                     .TDBatchNumber = lgTDBatchNo
                     .Auto = 0
 
-                    .InsertUpdateRecord(DataUpdateEnum.NewRecord)
+                    .InsertUpdateRecord(DataUpdateEnum.Insert)
 
                     VoucherGenMsg = VoucherGenMsg & (String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0265"), .TrnAuto, pAmt)) & "|"
                 End With

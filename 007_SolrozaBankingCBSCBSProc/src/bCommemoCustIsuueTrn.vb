@@ -325,8 +325,8 @@ Public Class bCommemoCustIsuueTrn
             ' For an add, rsMain is replaced by the lookup of key 0 below. The new row takes
             ' the columns of that table. While no sale has key 0, FillProperties is not run,
             ' so the values the caller set are kept.
-            If UpdateMode = DataUpdateEnum.duAdd AndAlso rsMain Is Nothing Then rsMain = New DataTable
-            If UpdateMode = DataUpdateEnum.duAdd Then
+            If UpdateMode = DataUpdateEnum.Insert AndAlso rsMain Is Nothing Then rsMain = New DataTable
+            If UpdateMode = DataUpdateEnum.Insert Then
                 GetRecord(0)
                 Dim dr As DataRow = rsMain.NewRow
                 rsMain.Rows.Add(dr)
@@ -373,7 +373,7 @@ Public Class bCommemoCustIsuueTrn
             ' saves. For example, a stock balance of 50 and a sale of 3 units leaves 47, and
             ' that change is kept even if the save below returns False.
             UpdateBrStockDetail(BranchCode, CommemoCode, NoOfUnits)
-            Return InsertUpdateRecord(DataUpdateEnum.duUpdate)
+            Return InsertUpdateRecord(DataUpdateEnum.Update)
         Catch ex As Exception
             Throw VSTLError(ex, "Pass", gModuleName)
         End Try
@@ -403,7 +403,7 @@ Public Class bCommemoCustIsuueTrn
             SPR = pSpr
             AuthoNode = pAuthoNode
             AuthoTime = Now
-            Return InsertUpdateRecord(DataUpdateEnum.duUpdate)
+            Return InsertUpdateRecord(DataUpdateEnum.Update)
         Catch ex As Exception
             Throw VSTLError(ex, "Reject", gModuleName)
         End Try
@@ -441,7 +441,7 @@ Public Class bCommemoCustIsuueTrn
                 .TrnAuto = 0
                 .ScrollID = 0
                 .TDBatchNumber = 0
-                .InsertUpdateRecord(DataUpdateEnum.duAdd)
+                .InsertUpdateRecord(DataUpdateEnum.Insert)
                 Dim lScrollId As Integer = .ScrollID
                 Dim BatchNumber As Integer = .TDBatchNumber
                 ' Each voucher appends one message ending in "|". VoucherGenMsg is never
@@ -489,7 +489,7 @@ Public Class bCommemoCustIsuueTrn
                     .CommemoCode = pCode
                     .BranchCode = lgBranchId
                     .Balance = .Balance - pAmt
-                    .InsertUpdateRecord(DataUpdateEnum.duUpdate)
+                    .InsertUpdateRecord(DataUpdateEnum.Update)
                 End If
             End With
 

@@ -247,12 +247,12 @@ Public Class bCommemoRativeMst
         Dim dTemp As New dCommemoRativeMst
         Try
             dTemp = New dCommemoRativeMst
-            If UpdateMode = DataUpdateEnum.NewRecord Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 If rsMain Is Nothing Then
                     rsMain = New DataTable
                 End If
             End If
-            If UpdateMode = DataUpdateEnum.NewRecord Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' The table returned for key 0 replaces the empty table created above and supplies
                 ' the columns of the new row. Key 0 is expected to match no record. A match would
                 ' overwrite the caller's properties through FillProperties and leave the added row

@@ -181,12 +181,12 @@ Public Class bCommemoStockDtl
         Dim dTemp As New dCommemoStockDtl
         Try
             dTemp = New dCommemoStockDtl
-            If UpdateMode = DataUpdateEnum.NewRecord Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 If rsMain Is Nothing Then
                     rsMain = New DataTable
                 End If
             End If
-            If UpdateMode = DataUpdateEnum.NewRecord Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' The 0 passed as the code becomes the string "0". That key must match no row. A
                 ' match would overwrite the caller's properties and leave the added row at index
                 ' 1, while FillRs writes row 0.

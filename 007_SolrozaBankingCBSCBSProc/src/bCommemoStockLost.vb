@@ -262,12 +262,12 @@ Public Class bCommemoStockLost
             dCommemoStockLost = New CBSData.dCommemoStockLost
             ' In insert mode, GetRecord(0) replaces rsMain with the table returned by the data
             ' layer, so NewRow gets its columns.
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.DatainsertMode AndAlso rsMain Is Nothing Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert AndAlso rsMain Is Nothing Then
                 rsMain = New DataTable
             End If
             ' FillRs always writes Rows(0). The new row is Rows(0) only when GetRecord(0) returned
             ' no rows.
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.DatainsertMode Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 Call GetRecord(0)
                 Dim RowMain As DataRow
                 RowMain = rsMain.NewRow
@@ -388,7 +388,7 @@ Public Class bCommemoStockLost
                     Else
                         Call GenerateCommemoStockBrLost(BranchCode, BrInvAcNo, LostPlAcno, pSpr, pTerminal, pAmt)
                     End If
-                    If Me.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.DatauPdateMode) = True Then
+                    If Me.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update) = True Then
                         Pass = True
                     Else
                         strError = "Error While Passing The Record|"
@@ -418,7 +418,7 @@ Public Class bCommemoStockLost
                     .BranchCode = lgBranchId
                     .Lost = .Lost + pAmt
                     .Balance = .Balance - pAmt
-                    .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.DatauPdateMode)
+                    .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update)
                 End If
             End With
             UpdateHOStockDetail = True
@@ -461,7 +461,7 @@ Public Class bCommemoStockLost
                 .TrnAuto = 0
                 .ScrollID = 0
                 .TDBatchNumber = 0
-                Call .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.DatainsertMode)
+                Call .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert)
                 mlngTrnSetNetRnn = .ScrollID
                 mrstmp = .TDBatchNumber
                 ' VoucherGenMsg is appended to with a "|" separator and never cleared in this
@@ -491,7 +491,7 @@ Public Class bCommemoStockLost
                 ' separate the two legs.
                 .ScrollID = mlngTrnSetNetRnn
                 .TDBatchNumber = mrstmp
-                Call .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.DatainsertMode)
+                Call .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert)
                 VoucherGenMsg = VoucherGenMsg & String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0265"), .TrnAuto, pAmt) & "|"
             End With
             GenerateCommemoStockBrLost = True
@@ -531,7 +531,7 @@ Public Class bCommemoStockLost
                 .TrnAuto = 0
                 .ScrollID = 0
                 .TDBatchNumber = 0
-                Call .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.DatainsertMode)
+                Call .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert)
                 mlngTrnSetNetRnn = .ScrollID
                 mrstmp = .TDBatchNumber
                 VoucherGenMsg = VoucherGenMsg & String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0265"), .TrnAuto, pAmt) & "|"
@@ -557,7 +557,7 @@ Public Class bCommemoStockLost
                 .TrnAuto = 0
                 .ScrollID = mlngTrnSetNetRnn
                 .TDBatchNumber = mrstmp
-                Call .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.DatainsertMode)
+                Call .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert)
                 VoucherGenMsg = VoucherGenMsg & String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0265"), .TrnAuto, pAmt) & "|"
             End With
             GenerateCommemoStockHoLost = True
@@ -586,7 +586,7 @@ Public Class bCommemoStockLost
                     Me.AuthoTime = System.DateTime.Now
                     Me.AuthoNode = pTerminal
                     Me.Status = 9
-                    If Me.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.DatauPdateMode) = True Then
+                    If Me.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update) = True Then
                         Reject = True
                     Else
                         strError = GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0027") & "|"

@@ -261,12 +261,12 @@ Public Class bCommemoStockReturn
         Try
 
             objData = New dCommemoStockReturn()
-            If UpdateMode = DataUpdateEnum.Add Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 If rsMain Is Nothing Then
                     rsMain = New DataTable
                 End If
             End If
-            If UpdateMode = DataUpdateEnum.Add Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' Add expects GetRecord(0) to return a table with no rows. FillRs writes to
                 ' Rows(0), so the new row must be the only one. A returned row would also
                 ' overwrite the caller's properties through FillProperties.
@@ -486,7 +486,7 @@ Public Class bCommemoStockReturn
                 .TrnAuto = 0
                 .ScrollID = 0
                 .TDBatchNumber = 0
-                Call .InsertUpdateRecord(DataUpdateEnum.Add)
+                Call .InsertUpdateRecord(DataUpdateEnum.Insert)
                 ' The debit leg must be inserted first. Its ScrollID and TDBatchNumber are read
                 ' back here and given to the credit leg, so both legs share one scroll and batch.
                 iScrollID = .ScrollID
@@ -517,7 +517,7 @@ Public Class bCommemoStockReturn
                 .TrnAuto = 0
                 .ScrollID = iScrollID
                 .TDBatchNumber = iTellerBatchDailyTxn
-                Call .InsertUpdateRecord(DataUpdateEnum.Add)
+                Call .InsertUpdateRecord(DataUpdateEnum.Insert)
                 VoucherGenMsg = VoucherGenMsg & String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0265"), .TrnAuto, pAmt) & "|"
             End With
 

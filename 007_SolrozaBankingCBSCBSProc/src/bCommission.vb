@@ -450,7 +450,7 @@ Public Class bCommission
 
             Dim rsTemp As DataRow
 
-            If UpdateMode = CBEnums.DataUpdateEnum.NewDataMode Then
+            If UpdateMode = CBEnums.DataUpdateEnum.Insert Then
                 If rsMain Is Nothing Then rsMain = New DataTable
                 ' GetRecord replaces rsMain with the data layer's table, so NewRow creates a
                 ' row with that table's columns rather than with those of the empty table
@@ -466,7 +466,7 @@ Public Class bCommission
             Call GetChargesType_ID(CType(ChargesID, CBEnums.ChargesPatternIdEnum), strChargesTP, shoChargesID)
             ChargesID = shoChargesID
             ChgType = strChargesTP
-            If UpdateMode = CBEnums.DataUpdateEnum.EditMode Then
+            If UpdateMode = CBEnums.DataUpdateEnum.Update Then
                 ' In edit mode the stored row is reread by AutoID, and FillRs then writes the
                 ' current properties over its row 0. If AutoID is not found, rsMain has no
                 ' rows and FillRs fails.

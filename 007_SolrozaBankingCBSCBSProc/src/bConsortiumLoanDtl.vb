@@ -288,7 +288,7 @@ Public Class bConsortiumLoanDtl
             ' In daUpdate mode rsMain becomes the table GetRecord returns for key 0, and a
             ' blank row is appended. FillRs fills Rows(0), which is that new row only when the
             ' fetched table was empty.
-            If UpdateMode = DataUpdateEnum.daUpdate Then
+            If UpdateMode = DataUpdateEnum.Update Then
                 GetRecord(0)
                 lrow = rsMain.NewRow
                 rsMain.Rows.Add(lrow)

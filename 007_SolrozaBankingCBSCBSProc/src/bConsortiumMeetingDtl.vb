@@ -167,7 +167,7 @@ Public Class bConsortiumMeetingDtl
             If rsMain Is Nothing Then rsMain = New DataTable
             ' rsMain becomes the table for key 0 with a blank row appended. FillRs writes
             ' Rows(0), which is the new row only when that table was empty.
-            If UpdateMode = DataUpdateEnum.daUpdate Then
+            If UpdateMode = DataUpdateEnum.Update Then
                 GetRecord(0)
                 lrow = rsMain.NewRow
                 rsMain.Rows.Add(lrow)

@@ -863,7 +863,7 @@ Public Class bConstituentBank
             ' NewDataMode appends a blank row, but FillRs fills only Rows(0). The appended row
             ' is the one filled only when the table was empty before this step. In OldDataMode
             ' the table must already hold a row, or FillRs fails on Rows(0).
-            If UpdateMode = EnumClass.DataUpdateEnum.NewDataMode Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 Dim R As DataRow
                 R = rsMain.NewRow
                 rsMain.Rows.Add(R)
@@ -899,15 +899,15 @@ Public Class bConstituentBank
                 Supervisor = pnSpr
                 AuthorisationDate = CurrDate
                 Status = ProductStatusEnum.Authorised
-                If pntPassReject = EnumClass.TransactionPassRejectEnum.PassTransaction Then
-                    If InsertUpdateRecord(EnumClass.DataUpdateEnum.OldDataMode) Then
+                If pntPassReject = EnumClass.TransactionPassRejectEnum.Pass Then
+                    If InsertUpdateRecord(EnumClass.DataUpdateEnum.Update) Then
                         PassReject = True
                     End If
-                ElseIf pntPassReject = EnumClass.TransactionPassRejectEnum.RejectTransaction Then
+                ElseIf pntPassReject = EnumClass.TransactionPassRejectEnum.Reject Then
                     ' Replaces the Authorised status set above. The other reject fields stay
                     ' as set.
                     Status = ProductStatusEnum.Rejected
-                    If InsertUpdateRecord(EnumClass.DataUpdateEnum.OldDataMode) Then
+                    If InsertUpdateRecord(EnumClass.DataUpdateEnum.Update) Then
                         PassReject = True
                     End If
                 End If

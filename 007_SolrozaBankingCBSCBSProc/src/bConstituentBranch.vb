@@ -541,7 +541,7 @@ Public Class bConstituentBranch : Inherits BusinessCommon
 
             ' FillRs fills only Rows(0), so the row added here gets the values only when the table
             ' had no rows before it.
-            If UpdateMode = DataUpdateEnum.AddNew Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 Dim mrow As DataRow = rsMain.NewRow
                 rsMain.Rows.Add(mrow)
             End If
@@ -583,13 +583,13 @@ Public Class bConstituentBranch : Inherits BusinessCommon
                 Me.Supervisor = pnSpr
                 Me.AuthorisationDate = lNowDate
                 Me.Status = 1
-                If pntPassReject = TransactionPassRejectEnum.Passing Then
-                    If Me.InsertUpdateRecord(DataUpdateEnum.ForModify) = True Then
+                If pntPassReject = TransactionPassRejectEnum.Pass Then
+                    If Me.InsertUpdateRecord(DataUpdateEnum.Update) = True Then
                         PassReject = True
                     End If
-                ElseIf pntPassReject = TransactionPassRejectEnum.Rejection Then
+                ElseIf pntPassReject = TransactionPassRejectEnum.Reject Then
                     Me.Status = 9
-                    If Me.InsertUpdateRecord(DataUpdateEnum.ForModify) = True Then
+                    If Me.InsertUpdateRecord(DataUpdateEnum.Update) = True Then
                         PassReject = True
                     End If
                 End If

@@ -329,12 +329,12 @@ Public Class bConstituentDDChq
             ' appended. FillRs writes into Rows(0), so this relies on that lookup returning no
             ' rows. Otherwise the new row is never filled, and FillProperties would overwrite the
             ' caller's values.
-            If UpdateMode = DataUpdateEnum.Insert_Mode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord(0)
             End If
 
-            If UpdateMode = DataUpdateEnum.Insert_Mode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 rsRow = rsMain.NewRow
                 rsMain.Rows.Add(rsRow)
 

@@ -51,7 +51,7 @@ Public Class bControlPara
                 ' The (+) marks an outer join, so a user's branch code with no BranchMaster row
                 ' still appears, with a null Name.
                 lSQL = "select Distinct BranchCode as code ,B.Name from users A,BranchMaster B Where A.BranchCode=B.Code(+) Order By A.BranchCode"
-            ElseIf obj.DBType = DataBaseTypeEnum.MSSQL Then
+            ElseIf obj.DBType = DataBaseTypeEnum.SQLSERVER Then
                 lSQL = "select Distinct BranchCode as code,B.Name from users A left outer join BranchMaster B on A.BranchCode=B.Code Order By A.BranchCode"
             End If
 
@@ -72,7 +72,7 @@ Public Class bControlPara
                 ' Lists each branch code found in the holiday calendar. A branch without a master
                 ' row keeps a null Name.
                 lSQL = "select Distinct BranchCode as code,B.Name from Calender A left Outer Join  BranchMaster B on (A.BranchCode=B.Code) Order By A.BranchCode"
-            ElseIf obj.DBType = DataBaseTypeEnum.MSSQL Then
+            ElseIf obj.DBType = DataBaseTypeEnum.SQLSERVER Then
                 lSQL = "select Distinct BranchCode as code ,B.Name from Calender A left outer join BranchMaster B on A.BranchCode=B.Code Order By A.BranchCode"
             End If
 
@@ -108,7 +108,7 @@ Public Class bControlPara
             If obj.DBType = DataBaseTypeEnum.ORACLE Then
                 ' Each label is padded to ten characters. A type outside 1 to 5 gets ten spaces.
                 lSQL = "select Distinct FLDSIQType,  decode(FLDSIQType,1,'Limit Rate',2, 'Doc. Rate ',3,'Secu. Rate',4,'Insu. Rate',5,'QIS Rate  ','          ') as Description from FLDSIQRatePattern order by FLDSIQType"
-            ElseIf obj.DBType = DataBaseTypeEnum.MSSQL Then
+            ElseIf obj.DBType = DataBaseTypeEnum.SQLSERVER Then
                 lSQL = "select Distinct FLDSIQType as code , Case When FLDSIQType=1 Then 'Limit Rate' When FLDSIQType=2 then 'Doc. Rate ' When FLDSIQType=3 Then 'Secu. Rate' When FLDSIQType=4 Then 'Insu. Rate' When FLDSIQType=5 Then 'QIS Rate  ' else space(10) End as Description from FLDSIQRatePattern order by FLDSIQType"
             End If
 

@@ -678,7 +678,7 @@ Public Class bCourierOutward
             ' GetRecord, FillRs writes nothing and the data layer receives an empty table, so
             ' updates depend on GetRecord having loaded the row first.
             If IsNothing(rsMain) = True Then rsMain = New DataTable()
-            If UpdateMode = DataUpdateEnum.dAdd Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' On a duplicate key the function returns its default False with ErrorStr set to
                 ' Trn0610, and nothing is written.
                 If RecordExists(CourierCode, PODNo) = True Then

@@ -476,7 +476,7 @@ Public Class bCreditRatePattern
 
             ' With Or, both conditions are always evaluated, and either one leads to a freshly
             ' built row.
-            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.NewDataMode Then
+            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' This call replaces rsMain with the table from the data layer. The new row below
                 ' takes its columns from that table, so the call must come before NewRow.
@@ -504,7 +504,7 @@ Public Class bCreditRatePattern
             ' Changes are logged only in EditMode and only when no date change is under way.
             ' RecordChanges reads the stored row, so it must run before FillRs overwrites that row
             ' with the property values.
-            If Me.AddEdit = EnumClass.DataUpdateEnum.EditMode Then
+            If Me.AddEdit = EnumClass.DataUpdateEnum.Update Then
                 If Not blnDateChange Then RecordChanges()
             End If
 
@@ -512,7 +512,7 @@ Public Class bCreditRatePattern
             InsertUpdateRecord = objData.InsertUpdateRecord(rsMain)
 
             If InsertUpdateRecord Then
-                If UpdateMode = EnumClass.DataUpdateEnum.NewDataMode Then
+                If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                     Dim obj As New bCreditRatePattern
                     obj = Nothing
                 End If
@@ -520,7 +520,7 @@ Public Class bCreditRatePattern
 
             ' A creation entry is added only for new patterns, and it uses branch 9999. Edits are
             ' logged field by field by RecordChanges instead.
-            If UpdateMode = EnumClass.DataUpdateEnum.NewDataMode Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 Call ADDChangeHistory(9999, "CreditRatePattern", "Code", Me.Code, "New Credit Rate Patterh " & Me.Code, Me.Code, 0, Me.lngUserID, Me.lngUserID, 1, Me.CorrectedNode, Me.Code, 0, Me.StartingDate, Nothing, 0)
             End If
 
@@ -655,7 +655,7 @@ Public Class bCreditRatePattern
                     ' Nothing in this class clears it, so it stays set for the rest of this
                     ' instance's life.
                     blnDateChange = True
-                    UpdateDateAndRateChange = Me.InsertUpdateRecord(EnumClass.DataUpdateEnum.NewDataMode)
+                    UpdateDateAndRateChange = Me.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                     If UpdateDateAndRateChange Then
                         blnDone = True
                     End If

@@ -132,12 +132,12 @@ Public Class bCurrWiseBranchDtl
             ' Create always reloads rsMain to get the table's columns, and other modes do so only
             ' when nothing was loaded yet. Otherwise they reuse the rows from the caller's
             ' GetRecord.
-            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Create Then
+            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' The 0 key is converted to the string "0" for pCurr. The Boolean result is
                 ' ignored, because only the table's schema is needed.
                 GetRecord(0, 0)
             End If
-            If UpdateMode = EnumClass.DataUpdateEnum.Create Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)
             Else

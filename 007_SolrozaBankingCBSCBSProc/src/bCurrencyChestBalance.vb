@@ -492,13 +492,13 @@ Public Class bCurrencyChestBalance
 
             ' This check only matters in AddNew mode. In other modes, rsMain must already hold a
             ' loaded row.
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.AddNew Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 If rsMain Is Nothing Then
                     rsMain = New DataTable
                 End If
             End If
 
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.AddNew Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' Loading with a date of 0 gives rsMain the table returned by the data layer, so
                 ' NewRow has its columns. It also replaces any DataTable set just above. If the
                 ' data layer returns Nothing, NewRow throws and the error is wrapped below. If a

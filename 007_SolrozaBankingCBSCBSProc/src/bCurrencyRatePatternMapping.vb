@@ -217,7 +217,7 @@ Public Class bCurrencyRatePatternMapping
         Dim lResult As Boolean
         Try
             dr = Nothing
-            If UpdateMode = EnumClass.DataUpdateEnum.Create Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 dr = dtMain.NewRow
             Else
                 ' If no row is loaded, this throws, and the error comes back wrapped by VSTLError.
@@ -226,7 +226,7 @@ Public Class bCurrencyRatePatternMapping
             FillRs(dr)
             ' The row is added only after FillRs, so column constraints such as AllowDBNull are
             ' checked against the filled values, not an empty row.
-            If UpdateMode = EnumClass.DataUpdateEnum.Create Then dtMain.Rows.Add(dr)
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then dtMain.Rows.Add(dr)
             lCurrencyData = New dCurrencyRatePatternMapping
             lResult = lCurrencyData.InsertUpdateRecord(dtMain)
             Return lResult

@@ -417,7 +417,7 @@ Public Class bCustAdditionalInfo
             ' For an insert, GetRecord(0) supplies a table with the stored column layout, and an
             ' empty row is added to hold the new record. FillRs writes row 0, so the added row is
             ' the one saved only when the lookup for code 0 returns no rows.
-            If rsMain Is Nothing OrElse UpdateMode = DataUpdateEnum.enuInsert Then
+            If rsMain Is Nothing OrElse UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord(0)
                 rsMain.Rows.Add(rsMain.NewRow())
@@ -425,7 +425,7 @@ Public Class bCustAdditionalInfo
             ' Change history must be taken before FillRs. RecordChanges compares the row as it was
             ' loaded with the current properties. Once FillRs copies the properties into the row,
             ' every comparison would find the two sides equal and nothing would be logged.
-            If UpdateMode = DataUpdateEnum.enuModify Then RecordChanges(UpdateMode)
+            If UpdateMode = DataUpdateEnum.Update Then RecordChanges(UpdateMode)
 
             FillRs()
 
@@ -462,7 +462,7 @@ Public Class bCustAdditionalInfo
 
             ' An insert has no earlier values to compare with, so it logs nothing and reports
             ' True. Otherwise the result is True only when at least one field change was logged.
-            If UpdateMode = DataUpdateEnum.enuInsert Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 RecordChanges = True : Exit Function
             End If
 

@@ -179,7 +179,7 @@ Public Class bCustCellDetails
                 End If
                 ' An edit of a number that has no stored row falls back to adding one.
                 ' RecordChanges then sees RowState Added and audits it as a new record.
-                If UpdateMode = Enums.EnumClass.DataUpdateEnum.Edit AndAlso rsMain.Rows.Count = 0 Then
+                If UpdateMode = Enums.EnumClass.DataUpdateEnum.Update AndAlso rsMain.Rows.Count = 0 Then
                     rsMain.Rows.Add(rsMain.NewRow())
                 End If
                 ' This must run before FillRs. It compares the values still stored in the row with

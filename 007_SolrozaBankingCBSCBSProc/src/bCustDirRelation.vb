@@ -267,10 +267,10 @@ Partial Public Class bCustDirRelation
             daCustDirRelation = New dCustDirRelation()
 
             ' On insert, the caller sets the properties first and then calls this method.
-            If UpdateMode = EnumClass.DataUpdateEnum.mInsert Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 If rsMain Is Nothing Then rsMain = New DataTable
             End If
-            If UpdateMode = EnumClass.DataUpdateEnum.mInsert Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' Insert relies on GetRecord(0) returning no row. The properties set by the caller
                 ' then survive, because FillProperties is skipped. The row added next becomes
                 ' Rows(0), which FillRs fills. On update, rsMain must still hold the record from

@@ -331,7 +331,7 @@ Partial Public Class bCustInsolventHistory
             ' For a new record, GetRecord(0) supplies the table's columns. This relies on it
             ' returning no rows, because the blank row added next must end up as Rows(0) for
             ' FillRs.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Add Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord(0)
                 ' BranchCode must be set before an add, because the entry date is the working date

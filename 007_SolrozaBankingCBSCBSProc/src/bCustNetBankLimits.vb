@@ -235,7 +235,7 @@ Public Class bCustNetBankLimits
         Try
             ' In insert mode any table loaded earlier is discarded, so FillRs fills a newly added
             ' row rather than editing the loaded one.
-            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.InsertMode Then
+            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' GetRecord swaps rsMain for the table the data layer returns, and the new row is
                 ' added to that table. If a matching set is found, FillProperties runs and
@@ -246,7 +246,7 @@ Public Class bCustNetBankLimits
             ' Update mode needs rsMain to hold at least one row from an earlier successful
             ' GetRecord. rsMain starts as an empty table, so without that load Rows(0) throws
             ' here.
-            If UpdateMode = EnumClass.DataUpdateEnum.UpdateMode Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Update Then
                 ' This must run before FillRs. RecordChanges compares the stored row in rsMain
                 ' with the properties, and once FillRs has copied the properties into that row
                 ' there is no difference left to log.
@@ -260,7 +260,7 @@ Public Class bCustNetBankLimits
             FillProperties()
             ' On insert only one history entry is written, keyed on BaseType. Per-field entries
             ' come from RecordChanges, which runs only in update mode.
-            If UpdateMode = EnumClass.DataUpdateEnum.InsertMode Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 Dim bCurr As New bCurrency
                 ' l_currency stays 0 when the currency code is not found, and the history entry is
                 ' still written.

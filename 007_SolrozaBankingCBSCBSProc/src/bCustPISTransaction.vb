@@ -513,7 +513,7 @@ Public Class bCustPISTransaction
             ' GetRecord(0) replaces rsMain, so the new row gets the columns FillRs writes. Its
             ' return value is ignored. If that lookup returns a row, FillProperties overwrites the
             ' caller's values. FillRs then fills Rows(0), not the row added here.
-            If UpdateMode = DataUpdateEnum.dupAdd Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 GetRecord(0)
                 rsMain.Rows.Add(rsMain.NewRow())
             End If
@@ -586,7 +586,7 @@ Public Class bCustPISTransaction
             Spr = pSpr
             AuthoNode = pAuthoNode
             AuthoTime = pAuthoTime
-            Reject = InsertUpdateRecord(DataUpdateEnum.dupEdit)
+            Reject = InsertUpdateRecord(DataUpdateEnum.Update)
 
         Catch ex As Exception
             Throw VSTLError(ex, "Reject", gModuleName)
@@ -620,7 +620,7 @@ Public Class bCustPISTransaction
             AuthoTime = pAuthoTime
             ' The entry is saved as authorised before holdings are touched. If the holdings update
             ' then fails, Pass returns False, and a second Pass is refused as already authorised.
-            Pass = InsertUpdateRecord(DataUpdateEnum.dupEdit)
+            Pass = InsertUpdateRecord(DataUpdateEnum.Update)
 
             If Pass Then
                 ' SelPurc 1 is treated as a sale. Any other value is treated as a purchase.
@@ -657,7 +657,7 @@ Public Class bCustPISTransaction
             mocScriptBalMst.Qty = Qty
             mocScriptBalMst.Balance = Qty
 
-            Return mocScriptBalMst.InsertUpdateRecord(DataUpdateEnum.dupAdd)
+            Return mocScriptBalMst.InsertUpdateRecord(DataUpdateEnum.Insert)
         Catch ex As Exception
             Throw VSTLError(ex, "UpdateCustScriptBalForPurchase", gModuleName)
         Finally

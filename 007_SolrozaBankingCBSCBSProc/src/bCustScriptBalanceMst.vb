@@ -155,7 +155,7 @@ Partial Public Class bCustScriptBalanceMst
 
             ' Update mode adds no row, so row 0 must already exist from an earlier GetRecord that
             ' found a record.
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.DataInsert Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain.Rows.Add(rsMain.NewRow)
             End If
 

@@ -292,7 +292,7 @@ Public Class bCustSignHistory
         Dim pData As New dCustomerSignatures
         Try
             mData = New dCustSignHistory
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.NewEntry Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' Reloads rsMain with Auto 0 so that the new row is created from that table and
                 ' carries its columns.
@@ -307,7 +307,7 @@ Public Class bCustSignHistory
                 rsMain.Rows(0)("AuthoNode") = AuthoNode
                 rsMain.Rows(0)("AuthorisedDateTime") = Now()
             End If
-            If UpdateMode = DataUpdateEnum.NewEntry Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 rsMain.Rows(0)("EntryNode") = EntryNode
                 rsMain.Rows(0)("EntryTime") = Now()
             End If

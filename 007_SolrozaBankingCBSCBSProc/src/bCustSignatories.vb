@@ -192,11 +192,11 @@ Partial Public Class bCustSignatories
             ' An insert always reloads with record 0 and customer 0 to get a table with the
             ' signatory columns. An update reuses the table from the last GetRecord, or reloads it
             ' if none is held.
-            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.DataInsert Then
+            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 Me.GetRecord(Me.mvarBranchCode, 0, 0)
             End If
 
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.DataInsert Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)
             Else

@@ -94,12 +94,12 @@ Public Class bCustTemplateMst
         Try
             dao = New dCustTemplateMst
 
-            If UpdateMode = EnumClass.DataUpdateEnum.iuInsertDefault AndAlso rsMain Is Nothing Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert AndAlso rsMain Is Nothing Then
 
                 rsMain = New DataTable()
             End If
 
-            If UpdateMode = EnumClass.DataUpdateEnum.iuInsertDefault Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' Reloads rsMain from the data layer for code 0, so the new row gets that table's
                 ' columns; the empty table made above is replaced.
                 Call GetRecord(0, Nothing)

@@ -268,14 +268,14 @@ Public Class bCustoemerSharesDetails
 			''In structure
 			''Fill a row of value data structure with property values
 
-			If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Add Then
+			If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Insert Then
 				' The table is reloaded so that it has the data layer's column layout before a new
 				' row is added.
 				rsMain = New DataTable
 				GetRecord(Acno, LimitNo, "")
 			End If
 
-			If UpdateMode = EnumClass.DataUpdateEnum.Add Then
+			If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
 				' On Add, the entry date is the branch working date, not the system clock.
 				dtmCurrentDate = FetchWorkingDate(BranchCode)
 				EntryDate = dtmCurrentDate

@@ -3,7 +3,7 @@ Option Explicit On
 Imports System.Math
 Imports System.Data.SqlClient
 Imports iCBSData
-Imports Solroza.Enums.EnumClass
+Imports Solroza.Banking.CBS.Enums.EnumClass
 
 Imports System.Transactions
 Imports Solroza.Banking.CBS.Enums.EnumClass

@@ -433,14 +433,14 @@ Public Class bCustomerCardLostDetails
             ' yet. GetRecord(0) then replaces it with the data layer's table for entry 0, whose
             ' columns FillRs writes into. When no row comes back, the caller's property values are
             ' left untouched.
-            If rsMain Is Nothing OrElse UpdateMode = EnumClass.DataUpdateEnum.InsertAll Then
+            If rsMain Is Nothing OrElse UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord(0)
             End If
             ' Only an insert adds a row. Any other mode writes over row 0 of the last loaded
             ' table, so an update needs a successful GetRecord or GetRecordByCardNo first;
             ' otherwise row 0 is missing or belongs to another record.
-            If UpdateMode = EnumClass.DataUpdateEnum.InsertAll Then rsMain.Rows.Add(rsMain.NewRow)
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then rsMain.Rows.Add(rsMain.NewRow)
             FillRs()
             Return cn.InsertUpdateRecord(rsMain)
         Catch ex As Exception

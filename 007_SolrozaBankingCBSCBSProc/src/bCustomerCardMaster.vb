@@ -124,13 +124,13 @@ Public Class bCustomerCardMaster
             objCustomerCardMaster = New dCustomerCardMaster
             ' On insert, or when nothing is loaded yet, rsMain is reloaded through GetRecord
             ' with code 0. This gives it the data layer's columns for the new row.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.InsertFlag Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord(CustNo, 0)
             End If
             ' FillRs writes only Rows(0). The added row is the one filled only when the table
             ' came back with no rows.
-            If UpdateMode = DataUpdateEnum.InsertFlag Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 dRow = rsMain.NewRow
                 rsMain.Rows.Add(dRow)
             End If
@@ -183,7 +183,7 @@ Public Class bCustomerCardMaster
                 If intPassRej = TransactionPassRejectEnum.Reject Then
                     Me.Status = 9
                 End If
-                blnSucceed = InsertUpdateRecord(DataUpdateEnum.UpdateFlag)
+                blnSucceed = InsertUpdateRecord(DataUpdateEnum.Update)
                 Return blnSucceed
             End If
         Catch ex As Exception
@@ -233,7 +233,7 @@ Public Class bCustomerCardMaster
 
             ' The duplicate lookup runs only on insert and only for a non-empty number.
             ' Updates are not checked against other cards.
-            If UpdateMode = DataUpdateEnum.InsertFlag AndAlso Me.CardNumber <> "" Then
+            If UpdateMode = DataUpdateEnum.Insert AndAlso Me.CardNumber <> "" Then
                 If objCustomerCardMaster.CheckDuplicateCardNumber(Me.CardNumber) Then
                     IsValid = False
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CustomerResource, "CustMsg0045") & "|"

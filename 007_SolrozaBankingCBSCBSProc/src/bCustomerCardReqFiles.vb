@@ -246,11 +246,11 @@ Partial Public Class bCustomerCardReqFiles
             ' A new table is fetched when none is loaded or when adding, so that FillRs has
             ' the columns to write into. In update mode the table from the last GetRecord call
             ' is kept, and the save goes to that loaded row.
-            If rsMain Is Nothing OrElse UpdateMode = EnumClass.DataUpdateEnum.AddNewMode Then
+            If rsMain Is Nothing OrElse UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 Me.GetRecord(0)
             End If
-            If UpdateMode = EnumClass.DataUpdateEnum.AddNewMode Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' The row must be added before FillRs, because FillRs writes only to Rows(0).
                 ' In add mode this row is Rows(0) only if the fetch above returned no rows.
                 rsMain.Rows.Add(rsMain.NewRow)

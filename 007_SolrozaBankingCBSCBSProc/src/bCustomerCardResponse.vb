@@ -425,12 +425,12 @@ Public Class bCustomerCardResponse
 			' A new record, or an edit with no row loaded, takes its table from GetRecord(0), and
 			' a new record adds its row to that table. Otherwise an edit needs an earlier
 			' GetRecord so that row 0 is the record being changed.
-			If (rsMain Is Nothing) OrElse (UpdateMode = EnumClass.DataUpdateEnum.NewDataMode) Then
+			If (rsMain Is Nothing) OrElse (UpdateMode = EnumClass.DataUpdateEnum.Insert) Then
 				rsMain = New DataTable
 				GetRecord(0)
 			End If
 			
-			If UpdateMode = EnumClass.DataUpdateEnum.NewDataMode Then
+			If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
 				rsMain.Rows.Add(rsMain.NewRow)
 			End If
 			
@@ -495,7 +495,7 @@ Public Class bCustomerCardResponse
                 Exit Function
 			End If
 			
-            If intPassReject = EnumClass.TransactionPassRejectEnum.PassValue Then
+            If intPassReject = EnumClass.TransactionPassRejectEnum.Pass Then
                 ' The entering operator may not pass their own response, but a reject has no such
                 ' check.
                 If OperatorId = pSpr Then
@@ -613,7 +613,7 @@ Public Class bCustomerCardResponse
             ' objCardReq is only created in the pass branch, so on a reject it is still Nothing
             ' here and is made fresh. A reject always returns True, even when no request matches
             ' IDNumber.
-            If intPassReject = EnumClass.TransactionPassRejectEnum.RejectValue Then
+            If intPassReject = EnumClass.TransactionPassRejectEnum.Reject Then
                 If objCardReq Is Nothing Then
                     objCardReq = New bCustomerCardRequest
                 End If
@@ -631,11 +631,11 @@ Public Class bCustomerCardResponse
                         ' DBNull when the response is saved below.
                         IDNumber = 0
                     End If
-                    objCardReq.InsertUpdateRecord(EnumClass.DataUpdateEnum.EditDataMode)
+                    objCardReq.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                 End If
 
                 Status = 9
-                InsertUpdateRecord(EnumClass.DataUpdateEnum.EditDataMode)
+                InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                 PassReject = True
                 Exit Function
             Else
@@ -643,12 +643,12 @@ Public Class bCustomerCardResponse
                 ' and the card records, each as a separate call. If a later save throws, the
                 ' response stays verified because this method does not undo it.
                 Status = 0
-                InsertUpdateRecord(EnumClass.DataUpdateEnum.EditDataMode)
+                InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                 ' The request always gets the card number and expiry from the response. Its New
                 ' fields only affect the card records below.
                 objCardReq.CardNumber = CardNumber
                 objCardReq.ExpiryDate = ExpiryDate
-                objCardReq.InsertUpdateRecord(EnumClass.DataUpdateEnum.EditDataMode)
+                objCardReq.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                 ' Only event 100 updates the request's card access, turns on ATM for the customer
                 ' and sends the ATM welcome alert.
                 If CardEvent = 100 Then
@@ -660,7 +660,7 @@ Public Class bCustomerCardResponse
                         objCardAcc.Supervisor = pSpr
                         objCardAcc.AuthoNode = pAuthoNode
                         objCardAcc.Authorisetime = Now
-                        objCardAcc.InsertUpdateRecord(EnumClass.DataUpdateEnum.EditDataMode)
+                        objCardAcc.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                     End If
 
                     Dim objCustEx As dCustomer
@@ -775,36 +775,36 @@ Public Class bCustomerCardResponse
                     objCard.CardCategory = objCardReq.CardCategory
 
                     If booIsNewCardIssue Then
-                        objCard.InsertUpdateRecord(EnumClass.DataUpdateEnum.EditDataMode)
+                        objCard.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                     Else
                         ' The same objCard is saved in new mode once per account. AcNo comes
                         ' first, then each of AcNo2 to AcNo6 that is above 0, and only AcNo
                         ' changes between these saves.
-                        objCard.InsertUpdateRecord(EnumClass.DataUpdateEnum.NewDataMode)
+                        objCard.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
 
                         If objCardReq.AcNo2 > 0 Then
                             objCard.AcNo = objCardReq.AcNo2
-                            objCard.InsertUpdateRecord(EnumClass.DataUpdateEnum.NewDataMode)
+                            objCard.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                         End If
 
                         If objCardReq.AcNo3 > 0 Then
                             objCard.AcNo = objCardReq.AcNo3
-                            objCard.InsertUpdateRecord(EnumClass.DataUpdateEnum.NewDataMode)
+                            objCard.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                         End If
 
                         If objCardReq.AcNo4 > 0 Then
                             objCard.AcNo = objCardReq.AcNo4
-                            objCard.InsertUpdateRecord(EnumClass.DataUpdateEnum.NewDataMode)
+                            objCard.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                         End If
 
                         If objCardReq.AcNo5 > 0 Then
                             objCard.AcNo = objCardReq.AcNo5
-                            objCard.InsertUpdateRecord(EnumClass.DataUpdateEnum.NewDataMode)
+                            objCard.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                         End If
 
                         If objCardReq.AcNo6 > 0 Then
                             objCard.AcNo = objCardReq.AcNo6
-                            objCard.InsertUpdateRecord(EnumClass.DataUpdateEnum.NewDataMode)
+                            objCard.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                         End If
                     End If
                 Next

@@ -192,7 +192,7 @@ Public Class bCustomerChangeHistory
             Dim draRow As DataRow
             ' In update mode the values go into the row already loaded, so GetRecord must have
             ' loaded the same record first.
-            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.InsertRecord Then
+            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' FillRs writes only Rows(0), so the row added below gets the values only when the
                 ' table returned for Auto 0 has no rows.
@@ -236,14 +236,14 @@ Public Class bCustomerChangeHistory
                 Me.AuthorisedDate = dtCurrentDate
 
                 If intPassReject = Enums.EnumClass.TransactionPassRejectEnum.Pass Then
-                    If InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.UpdateRecord) = True Then
+                    If InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update) = True Then
                         Return True
                     End If
 
                 ElseIf intPassReject = Enums.EnumClass.TransactionPassRejectEnum.Reject Then
                     ' A rejected change is told apart from a passed one only by Status 9.
                     Me.Status = 9
-                    If InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.UpdateRecord) = True Then
+                    If InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update) = True Then
                         PassReject = True
                     End If
                 End If

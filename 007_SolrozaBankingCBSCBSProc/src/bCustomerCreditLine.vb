@@ -560,12 +560,12 @@ Public Class bCustomerCreditLine
             ErrorString = ""
             ' GetRecord(0, 0) gives rsMain the table's columns, which FillRs needs because it
             ' addresses them by name. A blank row is then added for it to fill.
-            If UpdateMode = DataUpdateEnum.NewRecord Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord(0, 0)
                 lRow = rsMain.NewRow
                 rsMain.Rows.Add(lRow)
-            ElseIf UpdateMode = DataUpdateEnum.ModifyRecord Or Not rsMain Is Nothing Then
+            ElseIf UpdateMode = DataUpdateEnum.Update Or Not rsMain Is Nothing Then
                 rsMain = New DataTable
                 If Not GetRecordForUpdate(CrLineNo, CustNo) Then
                     ErrorString = ErrorString & String.Format(GetBusinessMessage(BusinessResource.CustomerResource, "CustMsg0046"), CrLineNo)
@@ -577,7 +577,7 @@ Public Class bCustomerCreditLine
             InsertUpdateRecord = lobjDCustCrLine.InsertUpdateRecord(rsMain)
 
             If InsertUpdateRecord = False Then
-                If UpdateMode = DataUpdateEnum.NewRecord Then
+                If UpdateMode = DataUpdateEnum.Insert Then
                     ErrorString = ErrorString & String.Format(GetBusinessMessage(BusinessResource.CustomerResource, "CustMsg0047"), CrLineNo)
                 Else
                     ErrorString = ErrorString & String.Format(GetBusinessMessage(BusinessResource.CustomerResource, "CustMsg0048"), CrLineNo)
@@ -591,7 +591,7 @@ Public Class bCustomerCreditLine
                 ' is authorised, while NonFundAmount goes straight into UsedNonFundAmt. The
                 ' customer's FundedCapital and NonFundedCapital rise by the same amounts. Example:
                 ' shadow 100 plus a new Amount of 200 gives 300.
-                If UpdateMode = DataUpdateEnum.NewRecord Then
+                If UpdateMode = DataUpdateEnum.Insert Then
                     InsertUpdateRecord = UpdateBankCreditLine(BankCrLineNo)
                     InsertUpdateRecord = UpdateCustomerFundedCapital()
 
@@ -600,7 +600,7 @@ Public Class bCustomerCreditLine
                 End If
                 ' With the flag set, a modified line moves Amount from shadow to used on the bank
                 ' line, the same step PassCrLine takes.
-                If UpdateMode = DataUpdateEnum.ModifyRecord And pblToUpdateBankCrLine Then
+                If UpdateMode = DataUpdateEnum.Update And pblToUpdateBankCrLine Then
                     InsertUpdateRecord = UpdateBankCrLineForAutho(TransactionPassRejectEnum.Pass)
                 End If
             End If
@@ -1608,7 +1608,7 @@ Public Class bCustomerCreditLine
             lobjBankCrLine = New bBankCreditLine
             If lobjBankCrLine.GetRecord(intBankCrLineNo) Then
                 lobjBankCrLine.ShadowUsedAmt = lobjBankCrLine.ShadowUsedAmt + Amount
-                UpdateBankCreditLine = lobjBankCrLine.InsertUpdateRecord(DataUpdateEnum.ModifyRecord)
+                UpdateBankCreditLine = lobjBankCrLine.InsertUpdateRecord(DataUpdateEnum.Update)
             Else
                 UpdateBankCreditLine = False
                 ErrorString = GetBusinessMessage(BusinessResource.CustomerResource, "CustMsg0091")
@@ -1685,7 +1685,7 @@ Public Class bCustomerCreditLine
             lobjBankCrLine = New bBankCreditLine
             If lobjBankCrLine.GetRecord(intBankCrLineNo) Then
                 lobjBankCrLine.UsedNonFundAmt = lobjBankCrLine.UsedNonFundAmt + NonFundAmount
-                UpdateBankNonFundingAmt = lobjBankCrLine.InsertUpdateRecord(DataUpdateEnum.ModifyRecord)
+                UpdateBankNonFundingAmt = lobjBankCrLine.InsertUpdateRecord(DataUpdateEnum.Update)
             Else
 
                 UpdateBankNonFundingAmt = False
@@ -1814,7 +1814,7 @@ Public Class bCustomerCreditLine
                 If intPassRej = TransactionPassRejectEnum.Pass Then
                     lobjBankCrLine.UsedAmount = lobjBankCrLine.UsedAmount + Me.Amount
                 End If
-                If Not lobjBankCrLine.InsertUpdateRecord(DataUpdateEnum.ModifyRecord) Then
+                If Not lobjBankCrLine.InsertUpdateRecord(DataUpdateEnum.Update) Then
                     UpdateBankCrLineForAutho = False
                     ErrorString = lobjBankCrLine.ErrorStr
                     Exit Function

@@ -336,7 +336,7 @@ Partial Public Class bCustomerDeathHistory : Inherits BusinessCommon
             ' A fresh instance, with rsMain still Nothing, takes this path even in Update
             ' mode, so the save adds a new row. After GetRecord has loaded rsMain, Update
             ' rewrites the loaded row.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Add Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
 
                 ' Called only for the columns it leaves in rsMain, which FillRs needs; its
@@ -356,7 +356,7 @@ Partial Public Class bCustomerDeathHistory : Inherits BusinessCommon
             FillRs()
             InsertUpdateRecord = dbCustomerDeathHistory.InsertUpdateRecord(rsMain)
 
-            If UpdateMode = DataUpdateEnum.Add Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' Relies on the data layer writing the generated key back into the row; a null
                 ' key gives 0 through Val.
                 AutoID = Val(rsMain.Rows(0).Item("Auto") & "")
@@ -468,7 +468,7 @@ Partial Public Class bCustomerDeathHistory : Inherits BusinessCommon
                 EntrySpr = iSpr
                 EntryAuthorisedDate = pWorkingDate
 
-                If intPassReject = TransactionPassRejectEnum.TransactionPass Then
+                If intPassReject = TransactionPassRejectEnum.Pass Then
 
                     ' Must be set before InsertUpdateRecord below. That save then skips
                     ' UpdateCustomer and, for an un-marking, calls MakeDeathEntryDirty.
@@ -504,7 +504,7 @@ Partial Public Class bCustomerDeathHistory : Inherits BusinessCommon
                         UpdateChangeHistory(BranchCode, "CustomerDeathHistory", 0, iSpr, 1, mNodeId, lngAuto, CustNo, Nothing)
                     End If
 
-                ElseIf intPassReject = TransactionPassRejectEnum.TransactionReject Then
+                ElseIf intPassReject = TransactionPassRejectEnum.Reject Then
 
                     blnReject = True
 
@@ -572,7 +572,7 @@ Partial Public Class bCustomerDeathHistory : Inherits BusinessCommon
 
                 rsCustomer = dbCustomer.GetRecord(CustNo, pMethodName)
 
-                If intPassReject = TransactionPassRejectEnum.TransactionPass Then
+                If intPassReject = TransactionPassRejectEnum.Pass Then
 
                     ' Set before the save so UpdateCustomer is skipped; with MarkInd 2 the
                     ' save also calls MakeDeathEntryDirty.
@@ -592,7 +592,7 @@ Partial Public Class bCustomerDeathHistory : Inherits BusinessCommon
 
                     PassRejectForAuthority = InsertUpdateRecord(DataUpdateEnum.Update)
 
-                ElseIf intPassReject = TransactionPassRejectEnum.TransactionReject Then
+                ElseIf intPassReject = TransactionPassRejectEnum.Reject Then
 
                     blnReject = True
 

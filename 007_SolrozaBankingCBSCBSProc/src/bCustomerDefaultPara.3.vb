@@ -1,6 +1,6 @@
 Imports System.Data.SqlClient
 Imports iCBSData
-Imports iCBSENUM
+Imports Solroza.Banking.CBS.Enums
 
 Partial Public Class bCustomerDefaultPara
     Inherits BusinessCommon

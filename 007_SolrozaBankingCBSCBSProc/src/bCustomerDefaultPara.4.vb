@@ -1,7 +1,7 @@
 Option Strict Off
 Option Explicit On
 
-Imports Solroza.Banking.CBS.iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 
 Partial Public Class bCustomerDefaultPara
     Inherits BusinessCommon

@@ -29,7 +29,7 @@ Partial Public Class bCustomerDefaultPara
             Dim objDCDP As New CBSData.dCustomerDefaultPara
             Dim rsTemp As DataRow
 
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.InsertMode Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' Loads the table for base type 0 only for its column layout; the returned table
                 ' replaces rsMain, and the result is ignored.

@@ -39,7 +39,7 @@ Partial Public Class bCustomerDefaultValues
 		Try
             TH = New dCustomerDefaultValues
 			
-            If UpdateMode = EnumClass.DataUpdateEnum.NewDataMode Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord(0)
                 r = rsMain.NewRow

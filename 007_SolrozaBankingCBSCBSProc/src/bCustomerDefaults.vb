@@ -225,14 +225,14 @@ Partial Public Class bCustomerDefaults
         Try
             objdCustomerDefaults = New Solroza.Banking.CBS.CBSData.dCustomerDefaults
 
-            If UpdateMode = DataUpdateEnum.Add AndAlso rsMain Is Nothing Then
+            If UpdateMode = DataUpdateEnum.Insert AndAlso rsMain Is Nothing Then
                 rsMain = New DataTable
             End If
 
             ' In Add mode the row comes from a lookup of template 0, field 0. The table that
             ' lookup returns supplies the columns for NewRow, and rsMain must not be Nothing
             ' afterwards or NewRow throws.
-            If UpdateMode = DataUpdateEnum.Add Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' If this lookup finds a row, GetRecord also runs FillProperties, which replaces
                 ' the caller's property values with that row's values before FillRs copies them
                 ' into the table.

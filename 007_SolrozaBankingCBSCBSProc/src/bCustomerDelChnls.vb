@@ -236,7 +236,7 @@ Public Class bCustomerDelChnls
                 rsMain = New DataTable
                 GetRecord(0)
             End If
-            If UpdateMode = EnumClass.DataUpdateEnum.NewDataMode Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 Dim r As DataRow
                 r = rsMain.NewRow
                 rsMain.Rows.Add(r)

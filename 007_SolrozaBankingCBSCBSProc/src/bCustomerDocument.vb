@@ -222,7 +222,7 @@ Public Class bCustomerDocument
             If Not rsMain Is Nothing Then
                 Dim dr As DataRow
                 Try
-                    If UpdateMode = DataUpdateEnum.EnuInsert Then
+                    If UpdateMode = DataUpdateEnum.Insert Then
                         dr = rsMain.NewRow
                         dr("DocumentName") = DocumentName
                         dr("Operator") = OperatorId
@@ -303,20 +303,20 @@ Public Class bCustomerDocument
         Try
             oCustomerDocument = New dCustomerDocument
 
-            If UpdateMode = DataUpdateEnum.EnuInsert Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' An insert needs a table object to exist, even though GetRecord below
                 ' replaces it.
                 If rsMain Is Nothing Then rsMain = New DataTable
             End If
 
-            If UpdateMode = DataUpdateEnum.EnuInsert Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' Loading code 0 gives rsMain its columns, so FillRs can call NewRow and set
                 ' fields by name. GetRecord overwrites the properties only when a row comes
                 ' back. When none does, the values the caller set are kept for FillRs to copy.
                 GetRecord(0, Nothing)
             End If
 
-            If UpdateMode = DataUpdateEnum.EnuUpdate Then
+            If UpdateMode = DataUpdateEnum.Update Then
                 ' RecordChanges must run before FillRs: it compares the values still stored in
                 ' row 0 with the property values. Once FillRs copies the properties into the
                 ' row, the two sides match and no history would be written. It also needs a
@@ -334,7 +334,7 @@ Public Class bCustomerDocument
             FillProperties()
 
 
-            If UpdateMode = DataUpdateEnum.EnuInsert Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' Same zero-to-9999 replacement as RecordChanges, so insert history never
                 ' carries branch 0.
                 If CorrectedBranchCode = 0 Then CorrectedBranchCode = 9999

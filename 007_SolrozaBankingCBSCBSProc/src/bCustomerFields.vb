@@ -129,7 +129,7 @@ Public Class bCustomerFields
       Try
          clsCustomerFields = New dCustomerFields
 
-         If UpdateMode = DataUpdateEnum.InsertMode Then
+         If UpdateMode = DataUpdateEnum.Insert Then
             If rsMain Is Nothing Then
                rsMain = New DataTable
             End If
@@ -137,7 +137,7 @@ Public Class bCustomerFields
 
          ' GetRecord(0) replaces rsMain with the table returned for code 0. The added row is
          ' Rows(0), the only row FillRs fills, only when that lookup returns no rows.
-         If UpdateMode = DataUpdateEnum.InsertMode Then
+         If UpdateMode = DataUpdateEnum.Insert Then
             ' Add new record
             GetRecord(0)
 

@@ -243,7 +243,7 @@ Public Class bCustomerFreez
             ' For an add, or before anything is loaded, GetRecord(0) brings back the table's
             ' columns and a blank row is added for FillRs. FillRs writes row 0, so that new row is
             ' the one saved only when GetRecord(0) returns no rows.
-            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.dAdd Then
+            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord(0)
                 rsMain.Rows.Add(rsMain.NewRow)

@@ -146,14 +146,14 @@ Public Class bCustomerGroupMaster
 
          ' FillRs fills only Rows(0), so the added row is the one saved only when the table held
          ' no other rows.
-         If UpdateMode = DataUpdateEnum.InsertMode Then
+         If UpdateMode = DataUpdateEnum.Insert Then
 
             rsTmp = rsMain.NewRow
             rsMain.Rows.Add(rsTmp)
          End If
          ' Must run before FillRs, because FillRs overwrites Rows(0) with the new values and no
          ' difference would be found afterwards.
-         If UpdateMode = DataUpdateEnum.UpdateMode Then
+         If UpdateMode = DataUpdateEnum.Update Then
             RecordChanges()
          End If
 
@@ -170,7 +170,7 @@ Public Class bCustomerGroupMaster
          FillProperties()
          ' Logged only after the save returns without error, using code as read back from the
          ' saved row.
-         If UpdateMode = DataUpdateEnum.InsertMode Then
+         If UpdateMode = DataUpdateEnum.Insert Then
             ADDChangeHistory(9999, "CustomerGroupMaster", "Code", code, "New Code " & code, code, 0, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, code, 0, Nothing, Nothing, 0)
          End If
       Catch ex As Exception

@@ -448,7 +448,7 @@ Partial Public Class bCustomerInwardChqTrn
             da = New dCustomerInwardChqTrn
             ' Or evaluates both conditions. A missing table always takes the insert path, whatever
             ' UpdateMode says.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.InsertMode Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' GetRecord(0) replaces the table created on the line above, and its result is the
                 ' table whose columns the new row uses. The caller's property values survive only

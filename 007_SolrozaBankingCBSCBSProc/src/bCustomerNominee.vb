@@ -211,7 +211,7 @@ Public Class bCustomerNominee
             Dim dNominee As New dCustomerNominee
             ' Both tests are evaluated because Or does not short-circuit. Each is harmless when
             ' rsMain is Nothing.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.NewRecordMode Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' GetRecord(0) supplies the column layout. When it returns no rows, the appended
                 ' blank row becomes row 0, the row FillRs writes to.

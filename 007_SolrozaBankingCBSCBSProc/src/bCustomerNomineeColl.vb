@@ -237,7 +237,7 @@ Public Class bCustomerNomineeColl
                         MyCustomerNominee.RelationCode = .Item(IntVar).RelationCode
                         MyCustomerNominee.Status = .Item(IntVar).Status
                         MyCustomerNominee.NomineeCustNo = .Item(IntVar).NomineeCustNo
-                        MyCustomerNominee.InsertUpdateRecord(DataUpdateEnum.UpdateExisting)
+                        MyCustomerNominee.InsertUpdateRecord(DataUpdateEnum.Update)
                         If RecordChanges = True Then
                             ' Birth date is compared only when both values are valid dates. A
                             ' blank or invalid date on either side logs nothing.
@@ -276,7 +276,7 @@ Public Class bCustomerNomineeColl
                         MyCustomerNominee.Percentage = .Item(IntVar).Percentage
                         MyCustomerNominee.Status = .Item(IntVar).Status
                         MyCustomerNominee.NomineeCustNo = .Item(IntVar).NomineeCustNo
-                        MyCustomerNominee.InsertUpdateRecord(DataUpdateEnum.AddNew)
+                        MyCustomerNominee.InsertUpdateRecord(DataUpdateEnum.Insert)
                         If RecordChanges = True Then
                             ' Uses the working date of the nominee's own branch. Each new row is
                             ' logged as one "Auto" entry, not as separate field changes.

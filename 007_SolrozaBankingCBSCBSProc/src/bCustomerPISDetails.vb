@@ -367,7 +367,7 @@ Public Class bCustomerPISDetails
             ' With no loaded record this path is taken whatever UpdateMode says. An UPDATEDATA
             ' call without a prior GetRecord on this instance therefore adds a new row instead of
             ' updating one.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.INSERTDATA Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 ' Insert a new record
                 rsMain = New DataTable
                 ' GetRecord(0) replaces rsMain with the data layer's table to get its columns.
@@ -379,7 +379,7 @@ Public Class bCustomerPISDetails
                 rsMain.Rows.Add(rsMain.NewRow)
             End If
 
-            If UpdateMode = DataUpdateEnum.UPDATEDATA Then
+            If UpdateMode = DataUpdateEnum.Update Then
                 authVal = Authorised
                 ' Changes are logged, and the record drops to UNAUTHORISED_MODIFIED, only when an
                 ' already authorised record is edited outside Pass or Reject. An edit to a record
@@ -569,7 +569,7 @@ Public Class bCustomerPISDetails
         Try
             blnTemp = False
             ' An insert has no old values to compare, so nothing is logged.
-            If UpdateMode = DataUpdateEnum.INSERTDATA Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 blnTemp = True
                 Return blnTemp
             End If

@@ -191,7 +191,7 @@ Public Class bCustomerRemarks
             clsTemp = New CBSData.dCustomerRemarks
 
 
-            If (rsMain Is Nothing) Or UpdateMode = DataUpdateEnum.InsertRecord Then
+            If (rsMain Is Nothing) Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' Loads the table for Auto 0 to get its columns. FillRs writes to row 0, so the
                 ' row appended below is used only when this call returns no rows.

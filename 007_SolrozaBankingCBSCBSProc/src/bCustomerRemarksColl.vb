@@ -216,7 +216,7 @@ Public Class bCustomerRemarksColl
                             objActiveRemarks.Remarks = .Item(xCount).Remarks
                             objActiveRemarks.RemType = .Item(xCount).RemType
                             objActiveRemarks.Status = .Item(xCount).Status
-                            objActiveRemarks.InsertUpdateRecord(DataUpdateEnum.UpdateRecord)
+                            objActiveRemarks.InsertUpdateRecord(DataUpdateEnum.Update)
 
                             If RecordChanges Then
                                 'Check the field changes and insert the records 
@@ -225,7 +225,7 @@ Public Class bCustomerRemarksColl
                                 End If
 
                                 If .Item(xCount).RemType <> objMainRemarks.Item(xCount).RemType Then
-                                    objHist.AddChanges(.Item(xCount).BranchCode, pBatchID, "CustomerRemarks", "RemType", objMainRemarks.Item(xCount).RemType, "Old Remark Type : " & gStatisticsDescr(spStatictics.RemarkType, objMainRemarks.Item(xCount).RemType), .Item(xCount).RemType, "New Remark Type : " & gStatisticsDescr(spStatictics.RemarkType, .Item(xCount).RemType), lgCustNo, 0, dtEffective, lngUserID, 0, 0, 0, DBNull.Value, objActiveRemarks.AutoID, 0, Nothing, Nothing)
+                                    objHist.AddChanges(.Item(xCount).BranchCode, pBatchID, "CustomerRemarks", "RemType", objMainRemarks.Item(xCount).RemType, "Old Remark Type : " & gStatisticsDescr(Enums.iEnumClass.spStatictics.RemarkTypes, objMainRemarks.Item(xCount).RemType), .Item(xCount).RemType, "New Remark Type : " & gStatisticsDescr(Enums.iEnumClass.spStatictics.RemarkTypes, .Item(xCount).RemType), lgCustNo, 0, dtEffective, lngUserID, 0, 0, 0, DBNull.Value, objActiveRemarks.AutoID, 0, Nothing, Nothing)
                                 End If
 
                                 If .Item(xCount).Status <> objMainRemarks.Item(xCount).Status Then
@@ -243,7 +243,7 @@ Public Class bCustomerRemarksColl
                         objActiveRemarks.Remarks = .Item(xCount).Remarks
                         objActiveRemarks.RemType = .Item(xCount).RemType
                         objActiveRemarks.Status = .Item(xCount).Status
-                        objActiveRemarks.InsertUpdateRecord(DataUpdateEnum.InsertRecord)
+                        objActiveRemarks.InsertUpdateRecord(DataUpdateEnum.Insert)
 
                         If RecordChanges Then
                             dtEffective = FetchWorkingDate(objActiveRemarks.BranchCode)

@@ -105,7 +105,7 @@ Public Class bCustomerSecDataColl
             I_BUSINESSDataObj = New CBSData.dCustomerSecurityData
             ' An empty collection saves nothing and still returns True.
             For iCtrIndex = 1 To mcolSecDataColl.Count
-                If CType(UpdateMode, Enums.EnumClass.DataUpdateEnum) = EnumClass.DataUpdateEnum.glUPDATEMODE_NEW Then
+                If CType(UpdateMode, Enums.EnumClass.DataUpdateEnum) = EnumClass.DataUpdateEnum.Insert Then
                     I_BUSINESSObj = CType(mcolSecDataColl.Item(iCtrIndex), bCustomerSecurityData)
                     If iCtrIndex = 1 Then
                         ' The next serial number is fetched once, from the first item's
@@ -117,7 +117,7 @@ Public Class bCustomerSecDataColl
                         I_BUSINESSDataObj = Nothing
                     End If
                     I_BUSINESSObj.SerialNumber = iSerialNumber
-                ElseIf CType(UpdateMode, Enums.EnumClass.DataUpdateEnum) = EnumClass.DataUpdateEnum.glUPDATEMODE_MODIFY Then
+                ElseIf CType(UpdateMode, Enums.EnumClass.DataUpdateEnum) = EnumClass.DataUpdateEnum.Update Then
                     ' The stored record is reloaded by its full key, and only the three values
                     ' are copied onto it. The other stored columns keep their database values.
                     If I_BUSINESSObj.GetRecord(CType(mcolSecDataColl.Item(iCtrIndex).CustNo, Integer), CType(mcolSecDataColl.Item(iCtrIndex).SecurityCrLineNo, Short), CType(mcolSecDataColl.Item(iCtrIndex).SerialNumber, Short), CType(mcolSecDataColl.Item(iCtrIndex).FieldNumber, Short)) Then

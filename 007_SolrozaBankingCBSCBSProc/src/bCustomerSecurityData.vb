@@ -244,13 +244,13 @@ Public Class bCustomerSecurityData
         Dim rsData As New Solroza.Banking.CBS.CBSData.dCustomerSecurityData
         Try
             rsData = New Solroza.Banking.CBS.CBSData.dCustomerSecurityData
-            If rsMain Is Nothing Or UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.gAddNewRecord Then
+            If rsMain Is Nothing Or UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' Loads rsMain from the data layer so that NewRow below has that table's columns.
                 ' The result replaces the empty table just created.
                 GetRecord(CustNo, SecurityCrLineNo, 0, 0, Nothing)
             End If
-            If UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.gAddNewRecord Then
+            If UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain.Rows.Add(rsMain.NewRow)
             End If
             FillRs()

@@ -399,7 +399,7 @@ Public Class bCustomerSecurityLine
             DCustSecLine = New dCustomerSecurityLine
             DCustSecLine = New dCustomerSecurityLine
 
-            If UpdateMode = EnumClass.DataUpdateEnum.dAdd Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' Loads the line's table so that dtMain has the row layout before FillRs writes to
                 ' it.
                 GetRecord(mvarCustNo, mvarSecurityCrLineNo)
@@ -410,7 +410,7 @@ Public Class bCustomerSecurityLine
                 Authorised = 1
                 dr = dtMain.NewRow
             End If
-            If UpdateMode = EnumClass.DataUpdateEnum.dUpdate Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Update Then
                 dtMain = DCustSecLine.GetRecord(CustNo, SecurityCrLineNo, "")
                 Authorised = 2
             End If
@@ -419,12 +419,12 @@ Public Class bCustomerSecurityLine
 
             FillProperties()
             If blnOK Then
-                If StockFreq > 0 And UpdateMode = EnumClass.DataUpdateEnum.dAdd Then
+                If StockFreq > 0 And UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                     GenerateStockSchedule()
                 End If
 
-                blnOK = AddSecurityDetails(IIf(UpdateMode = EnumClass.DataUpdateEnum.dAdd, True, False))
-                If UpdateMode = EnumClass.DataUpdateEnum.dUpdate Then
+                blnOK = AddSecurityDetails(IIf(UpdateMode = EnumClass.DataUpdateEnum.Insert, True, False))
+                If UpdateMode = EnumClass.DataUpdateEnum.Update Then
                     ' mvarOLDSecurityValue holds the SecurityValue this object had before its last
                     ' GetRecord loaded a row. FillProperties at this point has already put the
                     ' saved value into SecurityValue.
@@ -564,7 +564,7 @@ Public Class bCustomerSecurityLine
         Dim bStatstics As New bStatistics
         bStatstics = New bStatistics
         Try
-            If bStatstics.GetRecord(EnumClass.spStatictics.sInsurance, SecurityCode, Nothing, "") Then
+            If bStatstics.GetRecord(iEnumClass.spStatictics.sInsurance, SecurityCode, Nothing, "") Then
                 If bStatstics.InsuranceReqd = 1 Then
                     Return True
                 End If
@@ -619,15 +619,15 @@ Public Class bCustomerSecurityLine
                     ' Only details marked add or update are written: add marks them authorised 1,
                     ' update marks them 2. A detail with any other status is skipped here but
                     ' still goes through the insurance step.
-                    If .Item(iSecCount).Status = EnumClass.DataUpdateEnum.dAdd Then
+                    If .Item(iSecCount).Status = EnumClass.DataUpdateEnum.Insert Then
                         .Item(iSecCount).Authorised = 1
-                        If Not .Item(iSecCount).InsertUpdateRecord(EnumClass.DataUpdateEnum.dAdd, False, True, IsNewCustSecLine) Then
+                        If Not .Item(iSecCount).InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert, False, True, IsNewCustSecLine) Then
                             Me.ErrorStr = .Item(iSecCount).ErrorStr & "|" & GetBusinessMessage(BusinessResource.CustomerResource, "CustMsg0097") & "|"
                             Return False
                         End If
-                    ElseIf .Item(iSecCount).Status = EnumClass.DataUpdateEnum.dUpdate Then
+                    ElseIf .Item(iSecCount).Status = EnumClass.DataUpdateEnum.Update Then
                         .Item(iSecCount).Authorised = 2
-                        If Not .Item(iSecCount).InsertUpdateRecord(EnumClass.DataUpdateEnum.dUpdate, False, True, IsNewCustSecLine) Then
+                        If Not .Item(iSecCount).InsertUpdateRecord(EnumClass.DataUpdateEnum.Update, False, True, IsNewCustSecLine) Then
                             Me.ErrorStr = .Item(iSecCount).ErrorStr & "|" & GetBusinessMessage(BusinessResource.CustomerResource, "CustMsg0098") & "|"
                             Return False
                         End If
@@ -644,13 +644,13 @@ Public Class bCustomerSecurityLine
                             .SecuritySrNo = bSecurityDetails.SerialNo
                             .CustSecLineNo = Me.SecurityCrLineNo
                             .Operator_Renamed = Me.Operator_Renamed
-                            If .Status = EnumClass.DataUpdateEnum.dAdd Then
-                                If Not .InsertUpdateRecord(EnumClass.DataUpdateEnum.dAdd, False, True, IsNewCustSecLine, False) Then
+                            If .Status = EnumClass.DataUpdateEnum.Insert Then
+                                If Not .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert, False, True, IsNewCustSecLine, False) Then
                                     Me.ErrorStr = GetBusinessMessage(BusinessResource.CustomerResource, "CustMsg0099")
                                     Return False
                                 End If
-                            ElseIf .Status = EnumClass.DataUpdateEnum.dUpdate Then
-                                If Not .InsertUpdateRecord(EnumClass.DataUpdateEnum.dUpdate, False, True, IsNewCustSecLine, False) Then
+                            ElseIf .Status = EnumClass.DataUpdateEnum.Update Then
+                                If Not .InsertUpdateRecord(EnumClass.DataUpdateEnum.Update, False, True, IsNewCustSecLine, False) Then
                                     Me.ErrorStr = GetBusinessMessage(BusinessResource.CustomerResource, "CustMsg0100")
                                     Return False
                                 End If
@@ -669,14 +669,14 @@ Public Class bCustomerSecurityLine
                             bInsSlabDtlClr.Item(iInsCount).SecurityCode = Me.SecurityCode
                             bInsSlabDtlClr.Item(iInsCount).SecuritySrNo = bSecurityDetails.SerialNo
                             bInsSlabDtlClr.Item(iInsCount).CustSecLineNo = Me.SecurityCrLineNo
-                            If bInsSlabDtlClr.Item(iInsCount).Flag = EnumClass.DataUpdateEnum.dAdd Then
-                                blnOK = bInsSlabDtlClr.Item(iInsCount).InsertUpdateRecord(EnumClass.DataUpdateEnum.dAdd, False, True, IsNewCustSecLine)
+                            If bInsSlabDtlClr.Item(iInsCount).Flag = EnumClass.DataUpdateEnum.Insert Then
+                                blnOK = bInsSlabDtlClr.Item(iInsCount).InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert, False, True, IsNewCustSecLine)
                                 If Not blnOK Then
                                     Me.ErrorStr = GetBusinessMessage(BusinessResource.CustomerResource, "CustMsg0102")
                                     Return False
                                 End If
                             ElseIf bInsSlabDtlClr.Item(iInsCount).Flag = 2 Then
-                                blnOK = bInsSlabDtlClr.Item(iInsCount).InsertUpdateRecord(EnumClass.DataUpdateEnum.dUpdate, False, True, IsNewCustSecLine)
+                                blnOK = bInsSlabDtlClr.Item(iInsCount).InsertUpdateRecord(EnumClass.DataUpdateEnum.Update, False, True, IsNewCustSecLine)
                                 If Not blnOK Then
                                     Me.ErrorStr = GetBusinessMessage(BusinessResource.CustomerResource, "CustMsg0103")
                                     Return False
@@ -772,7 +772,7 @@ Public Class bCustomerSecurityLine
             bSecurityNature = New bSecurityNature
             If bSecurityNature.GetRecord(Me.SecurityCode) Then
                 bSecurityNature.UsedAmount = bSecurityNature.UsedAmount + mvarDiffSecValue
-                bSecurityNature.InsertUpdateRecord(EnumClass.DataUpdateEnum.dUpdate)
+                bSecurityNature.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
             End If
 
         Catch ex As Exception
@@ -832,7 +832,7 @@ Public Class bCustomerSecurityLine
                     ' already taken its DueDate, so the new value only feeds the year-end test.
                     dtDueDate = DateAdd(Microsoft.VisualBasic.DateInterval.Day, Me.StockFreq, dtDueDate)
 
-                    .InsertUpdateRecord(EnumClass.DataUpdateEnum.dAdd)
+                    .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                     If dtDueDate > YrEndDate Then
                         Exit For
                     End If

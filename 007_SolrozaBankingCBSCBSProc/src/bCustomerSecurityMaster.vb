@@ -563,10 +563,10 @@ Public Class bCustomerSecurityMaster
                 ' row is built on the table's columns. If that lookup finds a row, GetRecord
                 ' copies it into the properties, and the caller's values are replaced before
                 ' FillRs runs.
-                If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.AddMode Then
+                If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                     GetRecord(CustNo, 0)
                 End If
-                If UpdateMode = DataUpdateEnum.AddMode Then
+                If UpdateMode = DataUpdateEnum.Insert Then
                     ' Authorised 1 marks a new entry and 2 a modified one, both awaiting
                     ' PassReject. PassReject sets 0 once a supervisor acts.
                     Authorised = 1
@@ -575,7 +575,7 @@ Public Class bCustomerSecurityMaster
                     If IsCleanSecurity(SecurityCode, bInsuranceReqd) = True Then
                         bIsCleanSecurity = True
                     End If
-                ElseIf UpdateMode = DataUpdateEnum.ModifyMode Then
+                ElseIf UpdateMode = DataUpdateEnum.Update Then
                     Authorised = 2
                 End If
 
@@ -618,7 +618,7 @@ Public Class bCustomerSecurityMaster
                             objSecurityData.CustNo = CustNo
                             objSecurityData.BranchCode = BranchCode
                             objSecurityData.SecurityCrLineNo = SecurityCrLineNo
-                            If UpdateMode = DataUpdateEnum.AddMode Then
+                            If UpdateMode = DataUpdateEnum.Insert Then
                                 objSecurityData.Status = 0
                             Else
 
@@ -683,7 +683,7 @@ Public Class bCustomerSecurityMaster
             With objStatistics
                 ' The lookup is keyed by the security code passed in, through the
                 ' iSecodeToSecuritybasecode mapping.
-                If .GetRecord(spStatictics.iSecodeToSecuritybasecode, pSecCode) Then
+                If .GetRecord(iEnumClass.spStatictics.iSecodeToSecuritybasecode, pSecCode) Then
                     If .InsuranceReqd = 1 Then
                         bInsuranceReqd = True
                     Else

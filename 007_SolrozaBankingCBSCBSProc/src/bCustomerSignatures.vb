@@ -267,7 +267,7 @@ Public Class bCustomerSignatures
             oDatCustomerSignatures = New dCustomerSignatures
             ' FillRs and the stamps below always write Rows(0), so on Create the table must hold
             ' no row before the new one is added.
-            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Create Then
+            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' GetRecord with customer 0 gives rsMain its columns; if it finds no row the
                 ' caller's property values are kept, but a found row would overwrite them through
@@ -286,7 +286,7 @@ Public Class bCustomerSignatures
             End If
             ' On Create the entry node and current time are set here, replacing any entry time
             ' FillRs wrote.
-            If UpdateMode = EnumClass.DataUpdateEnum.Create Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 rsMain.Rows(0)("EntryNode") = EntryNode
                 rsMain.Rows(0)("EntryTime") = Now
             End If

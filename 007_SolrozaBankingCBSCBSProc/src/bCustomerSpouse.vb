@@ -258,7 +258,7 @@ Public Class bCustomerSpouse
             ' GetRecord(0, 0) gives rsMain the column layout, so NewRow has the right columns. If
             ' that call returned exactly one row, FillProperties would overwrite the values the
             ' caller set.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.conNew Then 'New Record
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then 'New Record
                 rsMain = New DataTable
                 GetRecord(0, 0)
                 ' Always overwrites any SpouseCode set by the caller. Abs turns -5 into 5. A
@@ -267,7 +267,7 @@ Public Class bCustomerSpouse
                 SpouseCode = System.Math.Abs(GetNextSpCode)
             End If
 
-            If UpdateMode = DataUpdateEnum.conNew Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 dr = rsMain.NewRow
             Else
                 ' Update mode edits the row loaded by an earlier GetRecord in place. Call
@@ -276,7 +276,7 @@ Public Class bCustomerSpouse
             End If
             FillRs(dr)
             ' The row is added only after FillRs, so it enters the table fully filled.
-            If UpdateMode = DataUpdateEnum.conNew Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 rsMain.Rows.Add(dr)
             End If
 
@@ -334,7 +334,7 @@ ErrHandler:
             If GetRecord(lgCustNo, intSpCode) Then
                 ' Only passing is blocked for the entry operator. The same operator may still
                 ' reject their own entry.
-                If (intPassRej = EnumClass.TransactionPassRejectEnum.PassTran) AndAlso (Operator_Renamed = lgSpr) Then
+                If (intPassRej = EnumClass.TransactionPassRejectEnum.Pass) AndAlso (Operator_Renamed = lgSpr) Then
                     ErrorStr = "Entry Operator and Authorision operator can not be same"
                     PassReject = False
                     Exit Function
@@ -344,11 +344,11 @@ ErrHandler:
                 Authorised = EnumClass.AuthorizationEnum.SupAuthorised
                 Supervisor = lgSpr
 
-                If intPassRej = EnumClass.TransactionPassRejectEnum.RejectTran Then
+                If intPassRej = EnumClass.TransactionPassRejectEnum.Reject Then
                     Status = 9
                 End If
                 ' Saves through the row that GetRecord just loaded into rsMain.
-                PassReject = InsertUpdateRecord(DataUpdateEnum.conUpdate)
+                PassReject = InsertUpdateRecord(DataUpdateEnum.Update)
             End If
         Catch ex As Exception
             Throw VSTLError(ex, "PassReject", g_modName)

@@ -338,7 +338,7 @@ Public Class bCustomerTypeControl
 
             ' A missing table is also taken down the insert path, even when UpdateMode asks for an
             ' update.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.InsertRecord Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
 
 
                 ' On insert, GetRecord(0) replaces this table with the one returned for code 0,
@@ -368,7 +368,7 @@ Public Class bCustomerTypeControl
 
             ' On insert, a single "New CustomerType" entry is written instead of per-field
             ' changes. On update, RecordChanges has already logged each changed field.
-            If UpdateMode = DataUpdateEnum.InsertRecord Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 Call ADDChangeHistory(9999, "CustomerTypeControl", "CustomerType", CStr(CustomerType), "New CustomerType " & CStr(CustomerType),
                  CustomerType, 0, Operator_Renamed, Operator_Renamed, 1, CorrectedNode, mvarBaseType, mvarCustomerType, Nothing, Nothing, 0)
             End If
@@ -542,7 +542,7 @@ Public Class bCustomerTypeControl
 
 
             ' A new type's description must not match any existing one.
-            If AddEdit = AcAddEditEnum.AddMode AndAlso Description <> "" Then
+            If AddEdit = AcAddEditEnum.Add AndAlso Description <> "" Then
                 'The Customer Type Description must be unique
                 blnExists = DuplicateDescription(Description)
                 If blnExists = True Then
@@ -551,7 +551,7 @@ Public Class bCustomerTypeControl
                     Exit Function
                 End If
             End If
-            If AddEdit = AcAddEditEnum.EditMode AndAlso Description <> "" Then
+            If AddEdit = AcAddEditEnum.Modify AndAlso Description <> "" Then
 
                 ' On edit, the uniqueness check runs only when the description differs from the
                 ' one captured by GetRecord, so re-saving an unchanged description is not tested

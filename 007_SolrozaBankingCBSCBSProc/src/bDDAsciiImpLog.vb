@@ -226,7 +226,7 @@ Public Class bDDAsciiImpLog
             If rsMain Is Nothing Then
                 rsMain = New DataTable
             End If
-            If UpdateMode = DataUpdateEnum.InsertData Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' Reloads rsMain so the new row gets the table's columns. FillRs writes Rows(0),
                 ' so this relies on key 0 returning no rows. If it found one, that row would be
                 ' written instead, and its values would first overwrite the properties.

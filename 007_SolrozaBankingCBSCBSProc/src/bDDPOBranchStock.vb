@@ -293,7 +293,7 @@ Public Class bDDPOBranchStock
 
             Dim obj As New dDDPOBranchStock
 
-            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.NewRecord Then
+            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' Loads the table layout only. This relies on auto 0 returning no rows: the new
                 ' row added below must be the only row, because FillRs writes to row 0. Properties
@@ -302,7 +302,7 @@ Public Class bDDPOBranchStock
                 GetRecord(0)
             End If
 
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.NewRecord Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' A new entry takes the branch working date, not the machine clock, as its
                 ' dispatch entry date.
                 DispatchEntryDate = FetchWorkingDate(BranchCode)
@@ -463,7 +463,7 @@ Public Class bDDPOBranchStock
                 If pPassRej = Enums.EnumClass.TransactionPassRejectEnum.Reject Then
                     Me.Status = 9
                 End If
-                Return Me.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.UpdateRecord)
+                Return Me.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update)
 
             End If
         Catch ex As Exception
@@ -486,7 +486,7 @@ Public Class bDDPOBranchStock
                 ReceivedEntryDate = FetchWorkingDate(BranchCode)
                 ReceivedOpr = pOpr
 
-                Return InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.UpdateRecord)
+                Return InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update)
             End If
 
         Catch ex As Exception

@@ -233,12 +233,12 @@ Public Class bDDPOStock
 
             ' Insert mode always reloads rsMain through GetRecord(0), so the table carries the
             ' stock columns before a new row is appended.
-            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.InserMode Then
+            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord(0, Nothing)
             End If
 
-            If UpdateMode = EnumClass.DataUpdateEnum.InserMode Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 EntryDate = Copydt
                 ' FillRs writes row 0, so on insert the table must be empty before this row is
                 ' added.
@@ -288,7 +288,7 @@ Public Class bDDPOStock
                     Status = 9        '9 is used for soft rejected transactions
                 End If
                 'Now Call the Update Method
-                PassReject = Me.InsertUpdateRecord(EnumClass.DataUpdateEnum.EditMode)
+                PassReject = Me.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
             End If
         Catch exp As Exception
             Throw VSTLError(exp, "PassReject", g_modName)

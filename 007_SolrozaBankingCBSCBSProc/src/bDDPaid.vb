@@ -196,7 +196,7 @@ Public Class bDDPaid
             If rsMain Is Nothing Then
                 rsMain = New DataTable
             End If
-            If UpdateMode = DataUpdateEnum.InsertData Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' Loads the table shape for the new row. FillRs targets Rows(0), so this relies on
                 ' the zero key finding no row. A found row would be the one written, and it would
                 ' first overwrite the properties.

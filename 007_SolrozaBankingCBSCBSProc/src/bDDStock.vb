@@ -182,7 +182,7 @@ Public Class bDDStock
             ' Insert mode reloads rsMain by the branch code and starting number set on this
             ' object. If a stored row is found here, it refills the properties from the database
             ' before they are written back.
-            If UpdateMode = EnumClass.DataUpdateEnum.InserMode Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 GetRecord(Me.BranchCode, Me.Startingnumber)
                 drow = rsMain.NewRow()
             End If

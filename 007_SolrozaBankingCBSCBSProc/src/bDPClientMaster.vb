@@ -1903,11 +1903,11 @@ Public Class bDPClientMaster
 
             If IsNothing(rsMain) Then rsMain = New DataTable
 
-            If UpdateMode = DataUpdateEnum.daAdd Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 GetRecord(0)
                 rsMain.Rows.Add(rsMain.NewRow)
                 Me.Authorised = 0
-            ElseIf UpdateMode = DataUpdateEnum.daEdit Then
+            ElseIf UpdateMode = DataUpdateEnum.Update Then
                 If blnRecordChanges = True Then
                     If RecordChanges() = False Then
                         ErrorStr = GetBusinessMessage(BusinessResource.TransResource, "Trn0550")
@@ -2975,7 +2975,7 @@ Public Class bDPClientMaster
         Try
             Me.Authorised = 3
             blnRecordChanges = False
-            Return Me.InsertUpdateRecord(DataUpdateEnum.daEdit)
+            Return Me.InsertUpdateRecord(DataUpdateEnum.Update)
 
         Catch ex As Exception
             Throw VSTLError(ex, "CloseDPClientMaster", gModuleName)
@@ -3038,27 +3038,27 @@ Public Class bDPClientMaster
             objStatistic = New bStatistics
 
             mvarCategoryDesc = ""
-            If Me.Category > 0 AndAlso objStatistic.GetRecord(spStatictics.spCDSL_Category, Me.Category, Nothing, "") = True Then
+            If Me.Category > 0 AndAlso objStatistic.GetRecord(Enums.iEnumClass.spStatictics.spCDSL_Category, Me.Category, Nothing, "") = True Then
                 mvarCategoryDesc = objStatistic.Descr
             End If
 
             mvarClientTypeDesc = ""
-            If Me.ClientType > 0 AndAlso objStatistic.GetRecord(spStatictics.ClientType, Me.ClientType, Nothing, "") = True Then
+            If Me.ClientType > 0 AndAlso objStatistic.GetRecord(Enums.iEnumClass.spStatictics.ClientType, Me.ClientType, Nothing, "") = True Then
                 mvarClientTypeDesc = objStatistic.Descr
             End If
 
             mvarClientSubTypeDesc = ""
-            If Me.ClientSubType > 0 AndAlso objStatistic.GetRecord(spStatictics.ClientSubType, Me.ClientSubType, Nothing, "") = True Then
+            If Me.ClientSubType > 0 AndAlso objStatistic.GetRecord(Enums.iEnumClass.spStatictics.ClientSubType, Me.ClientSubType, Nothing, "") = True Then
                 mvarClientSubTypeDesc = objStatistic.Descr
             End If
 
             mvarOccupationDesc = ""
-            If Me.Occupation > 0 AndAlso objStatistic.GetRecord(spStatictics.spOccupation, Me.Occupation, Nothing, "") = True Then
+            If Me.Occupation > 0 AndAlso objStatistic.GetRecord(Enums.iEnumClass.spStatictics.Occupation, Me.Occupation, Nothing, "") = True Then
                 mvarOccupationDesc = objStatistic.Descr
             End If
 
             mvarNomRelationDesc = ""
-            If Me.NomRelation > 0 AndAlso objStatistic.GetRecord(spStatictics.spRelation, Me.NomRelation, Nothing, "") = True Then
+            If Me.NomRelation > 0 AndAlso objStatistic.GetRecord(Enums.iEnumClass.spStatictics.Relation, Me.NomRelation, Nothing, "") = True Then
                 mvarNomRelationDesc = objStatistic.Descr
             End If
 

@@ -205,7 +205,7 @@ Public Class bDPGRepaymentSchd
 			If rsMain Is Nothing Then rsMain = New DataTable : GetRecord(0)
 			' In insert mode a blank row is appended before FillRs copies the properties into
 			' the table.
-			If UpdateMode = EnumClass.DataUpdateEnum.InsertMode Then rsMain.Rows.Add(rsMain.NewRow())
+			If UpdateMode = EnumClass.DataUpdateEnum.Insert Then rsMain.Rows.Add(rsMain.NewRow())
 			FillRs()
 
 			bResult = lData.InsertUpdateRecord(rsMain)

@@ -230,11 +230,11 @@ Public Class bDPMaster
 
             lData = New dDPMaster()
 
-            If UpdateMode = EnumClass.DataUpdateEnum.InsertMode Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 If rsMain Is Nothing = True Then rsMain = New DataTable
             End If
 
-            If UpdateMode = EnumClass.DataUpdateEnum.InsertMode = True Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert = True Then
                 ' In insert mode rsMain is replaced by the data layer's result for ID 0, and
                 ' then a new row is appended before FillRs runs.
                 GetRecord(0)

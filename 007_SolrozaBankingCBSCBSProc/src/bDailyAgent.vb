@@ -382,14 +382,14 @@ Public Class bDailyAgent
         Dim lclsDataList As dDailyAgent
         Try
             lclsDataList = New dDailyAgent
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.dCreateAuth Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 Call GetRecord(0, 0)
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)
                 Indicator = 0
 
-            ElseIf UpdateMode = Enums.EnumClass.DataUpdateEnum.dModifyAuth Then
+            ElseIf UpdateMode = Enums.EnumClass.DataUpdateEnum.Update Then
                 If Not mvarIsForPassReject Then
                     If Not mvarIsForBalanceUpdate Then
                         Call StoreToHistory()

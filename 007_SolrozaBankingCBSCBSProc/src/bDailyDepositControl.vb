@@ -528,7 +528,7 @@ Public Class bDailyDepositControl
 
             DATA = New dDailyDepositControl
             With rsMain
-                If UpdateMode = DataUpdateEnum.Add Then
+                If UpdateMode = DataUpdateEnum.Insert Then
                     '---Get empty recordset for adding records
                     rsMain = New DataTable
                     ' Account type 0 is used to fetch the table's columns. The added row must be
@@ -655,14 +655,14 @@ Public Class bDailyDepositControl
             ' GetRecord is called with the default reason GetRecord_Other, so it does not check
             ' the status here. PassReject itself does not require the record to be pending.
             If GetRecord(GetRecordConditionEnum.GetRecord_ForUpdate) Then
-                If pntPassReject = TransactionPassRejectEnum.Pass_Record Then
+                If pntPassReject = TransactionPassRejectEnum.Pass Then
                     Supervisor = pSpr
                     IsAuthorised = 0
                 Else
                     Supervisor = pSpr
                     IsAuthorised = 0
                 End If
-                PassReject = InsertUpdateRecord(DataUpdateEnum.Edit)
+                PassReject = InsertUpdateRecord(DataUpdateEnum.Update)
             Else
                 IsAuthorised = 0
                 PassReject = False

@@ -312,7 +312,7 @@ Public Class bDailyDepositTransaction
                 GetRecord(Auto_Renamed)
             End If
 
-            If UpdateMode = DataUpdateEnum.NewDataMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 drNew = rsMain.NewRow()
             End If
 
@@ -502,11 +502,11 @@ Public Class bDailyDepositTransaction
 					lngTmpAgnetCode = DRw("AgentCode")
 					objTmp = DRw("ImportDate")
 					lngBranchCode = DRw("BranchCode")
-					If pPassRejectTrn = TransactionPassRejectEnum.Passed Then
+					If pPassRejectTrn = TransactionPassRejectEnum.Pass Then
 						DRw("Status") = 1
 						DRw("Supervisor") = pSpr
 						DRw("Authorised") = 1
-					ElseIf pPassRejectTrn = TransactionPassRejectEnum.Rejected Then
+					ElseIf pPassRejectTrn = TransactionPassRejectEnum.Reject Then
 						DRw("Status") = 9
 					End If
 				Next
@@ -1109,7 +1109,7 @@ Public Class bDailyDepositTransaction
 						'' pass the transaction
 						If .IsPassing(0, IIf(AutorisedBy = 0, Operator_Renamed, AutorisedBy)) Then
 							'' Update the transaction
-							If .InsertUpdateRecord(DataUpdateEnum.NewDataMode) Then
+							If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
 								lblnPass = True
 							End If
 						Else
@@ -1141,7 +1141,7 @@ Public Class bDailyDepositTransaction
 							'' pass the transaction
 							If .IsPassing(0, IIf(AutorisedBy = 0, Operator_Renamed, AutorisedBy)) Then
 								'' Update the transaction
-								If .InsertUpdateRecord(DataUpdateEnum.NewDataMode) Then
+								If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
 									' The amount is added only after the credit is saved, so the
 									' running total never includes a failed credit.
 									mvarCurAgentTotal = mvarCurAgentTotal + pAmount
@@ -1216,7 +1216,7 @@ Public Class bDailyDepositTransaction
 						' batch number are read after it.
 						pDrAtuo = .TrnAuto
 						'' Update the transaction
-						If .InsertUpdateRecord(DataUpdateEnum.NewDataMode) Then
+						If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
 							lblnPass = True
 						End If
 					End If
@@ -1248,7 +1248,7 @@ Public Class bDailyDepositTransaction
 						.CurrencyCode = gAcCurrency(pPartyAc)
 						lblnPass = False
 						If .IsValid Then
-							If .InsertUpdateRecord(DataUpdateEnum.NewDataMode) Then
+							If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
 								pCrAtuo = .TrnAuto
 								pTDBatchNumber = .TDBatchNumber
 								mvarCurAgentTotal = mvarCurAgentTotal + pAmount
@@ -1308,7 +1308,7 @@ Public Class bDailyDepositTransaction
 					.TrnProcessType = 5
 					lblnPass = False
 					If .IsValid Then
-						If .InsertUpdateRecord(DataUpdateEnum.NewDataMode) Then
+						If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
 							mvarCurAgentTotal = mvarCurAgentTotal + pAmount
 							lblnPass = True
 						End If
@@ -1345,7 +1345,7 @@ Public Class bDailyDepositTransaction
 				.Supervisor = pOpr
 				.TrnProcessType = 5
 				If .IsValid Then
-					If .InsertUpdateRecord(DataUpdateEnum.NewDataMode) Then
+					If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
 					Else
 						PostTDSVouchers = False
 						ErrorStr = .ErrorStr
@@ -1392,7 +1392,7 @@ Public Class bDailyDepositTransaction
 					lblnPass = False
 					If .IsValid Then
 
-						If .InsertUpdateRecord(DataUpdateEnum.NewDataMode) Then
+						If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
 							.SaveDepositTransaction(0, False)
 							lblnPass = True
 						End If
@@ -2097,7 +2097,7 @@ Public Class bDailyDepositTransaction
 							.DepositAmount = .DepositAmount + rs("TransactionAmount")
 							.InstallmentPaidDate = pForDate
 							.PaidInstallment = .PaidInstallment + 1
-							If .InsertUpdateRecord(DataUpdateEnum.OnlyUpdate) Then
+							If .InsertUpdateRecord(DataUpdateEnum.Update) Then
 							End If
 						End If
 					End If
@@ -2120,7 +2120,7 @@ Public Class bDailyDepositTransaction
 				If .GetRecord(pBranchCode, pAgentCode, GetRecordConditionEnum.enmAll, GetRecordReasonEnum.enmForAgentCom) Then
 					.LastCreditDate = pEntryDate
 					.IsForBalanceUpdate = True
-					.InsertUpdateRecord(DataUpdateEnum.OnlyUpdate)
+					.InsertUpdateRecord(DataUpdateEnum.Update)
 					.IsForBalanceUpdate = False
 				End If
 			End With
@@ -2142,7 +2142,7 @@ Public Class bDailyDepositTransaction
 				If .GetRecord(pBranchCode, pAgentCode, GetRecordConditionEnum.enmAll, GetRecordReasonEnum.enmForAgentCom) Then
 					.EntryDate = pEntryDate
 					.IsForBalanceUpdate = True
-					.InsertUpdateRecord(DataUpdateEnum.OnlyUpdate)
+					.InsertUpdateRecord(DataUpdateEnum.Update)
 					.IsForBalanceUpdate = False
 				End If
 			End With
@@ -2262,7 +2262,7 @@ Public Class bDailyDepositTransaction
 					.TrnProcessType = 5
 					blnPostedInRes = False
 					If .IsValid Then
-						If .InsertUpdateRecord(DataUpdateEnum.NewDataMode) Then
+						If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
 							blnPostedInRes = True
 						Else
 							ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0435") & .ErrorStr & "|"
@@ -2289,7 +2289,7 @@ Public Class bDailyDepositTransaction
 						.OperatorID = pOpr
 						.TrnProcessType = 5
 						If .IsValid Then
-							If .InsertUpdateRecord(DataUpdateEnum.NewDataMode) Then
+							If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
 								blnPostedInRes = True
 							Else
 								ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0435") & .ErrorStr & "|"
@@ -2789,7 +2789,7 @@ Public Class bDailyDepositTransaction
 					.TrnProcessType = 5
 					lblnPass = False
 					If .IsValid Then
-						If .InsertUpdateRecord(DataUpdateEnum.NewDataMode) Then
+						If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
 							If pLienAmount <> 0 Then
 								.AcNo = pAgentAcno
 								.CrDr = TransactionNatureEnum.CashCredit
@@ -2812,7 +2812,7 @@ Public Class bDailyDepositTransaction
 								.Supervisor = pOpr
 								.TrnProcessType = 5
 								If .IsValid Then
-									.InsertUpdateRecord(DataUpdateEnum.NewDataMode)
+									.InsertUpdateRecord(DataUpdateEnum.Insert)
 								End If
 							End If
 							If pComm1Amt <> 0 Then
@@ -2838,7 +2838,7 @@ Public Class bDailyDepositTransaction
 								.Supervisor = pOpr
 								.TrnProcessType = 5
 								If .IsValid Then
-									.InsertUpdateRecord(DataUpdateEnum.NewDataMode)
+									.InsertUpdateRecord(DataUpdateEnum.Insert)
 								End If
 							End If
 							If pComm2Amt <> 0 Then
@@ -2862,7 +2862,7 @@ Public Class bDailyDepositTransaction
 								.Supervisor = pOpr
 								.TrnProcessType = 5
 								If .IsValid Then
-									.InsertUpdateRecord(DataUpdateEnum.NewDataMode)
+									.InsertUpdateRecord(DataUpdateEnum.Insert)
 								End If
 							End If
 							mvarCurAgentTotal = mvarCurAgentTotal + pLienAmount + pComm1Amt + pComm2Amt

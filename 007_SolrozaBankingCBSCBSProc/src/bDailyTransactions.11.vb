@@ -291,7 +291,7 @@ EndIsValidForOthPay:
                                            ' later approval.
                                            .Supervisor = pOpr
 
-                                           .InsertUpdateRecord(DataUpdateEnum.DBADD)
+                                           .InsertUpdateRecord(DataUpdateEnum.Insert)
                                        End With
 
                                        Dim objLimitAcs As New bLimitAccount
@@ -333,7 +333,7 @@ EndIsValidForOthPay:
                                            ' The overdraft entry is recorded only when the limit
                                            ' row is saved. objTrans is created once and reused by
                                            ' later calls.
-                                           If .InsertUpdateRecord(DataUpdateEnum.DBADD) Then
+                                           If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                                If objTrans Is Nothing Then objTrans = New dDailytransactions
                                                objTrans.InsertSBCATODEntry(pAutoNo, pBranchCode, pTrnDate, pAcno, .LimitNumber, CShort(.CustCreditLineNo), pOpr, pEntryNode, AuthorisationType.TypeUnAuthorised, AuthorisationType.TypeUnAuthorised)
                                            End If
@@ -359,7 +359,7 @@ EndIsValidForOthPay:
                If CrDr = TransactionNatureEnum.TrnNatureCashDebit Then
                    ' And binds before Or, so this holds only in the Payment process, for either
                    ' add or update. The supervisor is passed when set, otherwise the operator.
-                   If UpdateMode = DataUpdateEnum.DBADD And TrnProcessType = TransProcessEnum.ProcTransPayment Or UpdateMode = DataUpdateEnum.DBUPDATE And TrnProcessType = TransProcessEnum.ProcTransPayment Then ''--for TOD Generation
+                   If UpdateMode = DataUpdateEnum.Insert And TrnProcessType = TransProcessEnum.ProcTransPayment Or UpdateMode = DataUpdateEnum.Update And TrnProcessType = TransProcessEnum.ProcTransPayment Then ''--for TOD Generation
                        CheckAndGenerateTODEntry(True, mvarAuto, mvarBranchCode, mvarTrnDate, mvarAcNo, TransactionNatureEnum.TrnNatureCashDebit, mvarAmount, IIf(mvarSupervisor = 0, mvarOperator, mvarSupervisor), mvarEntryNode, ErrMsg) '**TOD 
                    End If
 
@@ -369,14 +369,14 @@ EndIsValidForOthPay:
                        UpdateChequeDetails(UpdateMode)
                    End If
 
-                   If UpdateMode = DataUpdateEnum.DBADD Then
+                   If UpdateMode = DataUpdateEnum.Insert Then
                        ' In add mode, a debit with no token leaves before token consumption.
                        If mToken = "" Then Exit Sub ''******* for self a/c transfer
                        objToken = New bTokenMaster
                        If objToken.GetRecord(BranchCode, mToken) Then
                            ' Marks the token consumed so it cannot be presented again.
                            objToken.Status = 1 ''TokenStatus.Consumed
-                           lret = objToken.InsertUpdateRecord(DataUpdateEnum.DBUPDATE)
+                           lret = objToken.InsertUpdateRecord(DataUpdateEnum.Update)
                        End If
                    End If
 
@@ -464,7 +464,7 @@ EndIsValidForOthPay:
 
                ' Same rule as for cash debits: overdraft generation runs only in the Payment
                ' process, on add or update.
-               If UpdateMode = DataUpdateEnum.DBADD And TrnProcessType = TransProcessEnum.ProcTransPayment Or UpdateMode = DataUpdateEnum.DBUPDATE And TrnProcessType = TransProcessEnum.ProcTransPayment Then  ''--for TOD Generation
+               If UpdateMode = DataUpdateEnum.Insert And TrnProcessType = TransProcessEnum.ProcTransPayment Or UpdateMode = DataUpdateEnum.Update And TrnProcessType = TransProcessEnum.ProcTransPayment Then  ''--for TOD Generation
                    CheckAndGenerateTODEntry(True, mvarAuto, mvarBranchCode, mvarTrnDate, mvarAcNo, TransactionNatureEnum.TrnNatureClearingDebit, mvarAmount, IIf(mvarSupervisor = 0, mvarOperator, mvarSupervisor), mvarEntryNode, ErrMsg) '**TOD 
                End If
 
@@ -475,7 +475,7 @@ EndIsValidForOthPay:
                ' The constituent-bank transfer runs only on add. Updates and deletes skip it.
                If Not IsDBNull(IsChqOfConstituentBank) And IsChqOfConstituentBank = 1 Then
                    '-- For Consticuent Bank CBS Transfer
-                   If UpdateMode = DataUpdateEnum.DBADD Then
+                   If UpdateMode = DataUpdateEnum.Insert Then
                        UpdateTrnSplForConstBankDDChq()
                    End If
                End If

@@ -23,7 +23,7 @@ Partial Public Class bDailyTransactions
                 And mvarCrDr = EnumClass.TransactionNatureEnum.Both _
                 And (TrnProcessType = EnumClass.TransProcessEnum.DataEntry _
                 Or TrnProcessType = EnumClass.TransProcessEnum.Verification _
-                Or (UpdateMode = EnumClass.DataUpdateEnum.InsertData _
+                Or (UpdateMode = EnumClass.DataUpdateEnum.Insert _
                 And TrnProcessType = EnumClass.TransProcessEnum.Authorisation)) Then 'If Demand Draft is done at AccountsEntry (Counter)
 
                 Recordfound = True
@@ -35,7 +35,7 @@ Partial Public Class bDailyTransactions
                 ' On verification of an existing voucher the remittance row must already exist,
                 ' and nothing is written here if it is missing. Other cases write without a
                 ' lookup.
-                If UpdateMode = EnumClass.DataUpdateEnum.UpdateData _
+                If UpdateMode = EnumClass.DataUpdateEnum.Update _
                     And TrnProcessType = EnumClass.TransProcessEnum.Verification Then
                     Recordfound = RemitDetails.GetRecord(mvarBranchCode, mvarTrnDate, mvarAuto)
                 End If
@@ -179,9 +179,9 @@ Partial Public Class bDailyTransactions
             If (CrDr >= EnumClass.TransactionNatureEnum.Credit _
                 And CrDr <= EnumClass.TransactionNatureEnum.Both _
                 And VoucherType = EnumClass.VoucherTypesEnum.PostalOrder) _
-                And ((UpdateMode = EnumClass.DataUpdateEnum.UpdateData _
+                And ((UpdateMode = EnumClass.DataUpdateEnum.Update _
                 And TrnProcessType = EnumClass.TransProcessEnum.Authorisation) _
-                Or (UpdateMode = EnumClass.DataUpdateEnum.InsertData _
+                Or (UpdateMode = EnumClass.DataUpdateEnum.Insert _
                 And TrnProcessType = EnumClass.TransProcessEnum.Authorisation)) Then
                 'To insert the payorder details
 
@@ -205,7 +205,7 @@ Partial Public Class bDailyTransactions
                     .Status = 0
                     .PrintedStatus = 0
 
-                    Status = .InsertUpdateRecord(EnumClass.DataUpdateEnum.InsertData)
+                    Status = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                     If Status = False Then
                         ErrorStr = ErrorStr + GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0161") + "|"
                         Exit Sub
@@ -251,7 +251,7 @@ Partial Public Class bDailyTransactions
                             .PaymentDate = DBNull.Value
                             .PaidSupervisor = 0
                         End If
-                        Status = .InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateData)
+                        Status = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                         If Status = False Then
                             ErrorStr = ErrorStr + GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0162") + "|"
                             Exit Sub
@@ -290,14 +290,14 @@ Partial Public Class bDailyTransactions
                         ' The TDS amount is read before the insert and the reload below, so the
                         ' voucher is posted for the amount supplied at entry.
                         lTDSAmount = .TDSAmount
-                        InsertStatus = .InsertUpdateRecord(EnumClass.DataUpdateEnum.InsertData)
+                        InsertStatus = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
 
                         If InsertStatus = False Then
                             ' An insert failure is only added to ErrorStr; the method does not
                             ' exit, and no TDS voucher is posted.
                             ErrorStr = ErrorStr + GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0163") + "|"
                         Else
-                            If UpdateMode = EnumClass.DataUpdateEnum.InsertData Then
+                            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                                 OthPayDrAuto = TrnAuto
                                 'if no record found then
                                 If Not .GetRecord(TrnAuto, TrnDate, BranchCode) Then Exit Sub
@@ -327,7 +327,7 @@ Partial Public Class bDailyTransactions
                     ' On verification the row is updated and the tax voucher number is looked up
                     ' with the guard set.
                     BlnDelTDSChBk = True
-                    OtherPayment.InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateData)
+                    OtherPayment.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                     GetTaxVchNoAgainstOthPay()
                     BlnDelTDSChBk = False
                 ElseIf (TrnProcessType = EnumClass.TransProcessEnum.UndoDelete _
@@ -335,7 +335,7 @@ Partial Public Class bDailyTransactions
                     ' On delete or undo delete the row is updated and the tax voucher link removed
                     ' under the same guard.
                     BlnDelTDSChBk = True
-                    OtherPayment.InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateData)
+                    OtherPayment.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                     DelTaxVchNoAgainstOthPay()
                     BlnDelTDSChBk = False
                 End If
@@ -392,7 +392,7 @@ Partial Public Class bDailyTransactions
                 ElseIf TrnProcessType = EnumClass.TransProcessEnum.UndoDelete Then
                     With GovtDetailsObj
                         .Valid = 0
-                        Status = .InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateData)
+                        Status = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                     End With
                 End If
             End If
@@ -484,7 +484,7 @@ Partial Public Class bDailyTransactions
                 If (TrnProcessType = EnumClass.TransProcessEnum.DataEntry _
                     Or TrnProcessType = EnumClass.TransProcessEnum.Verification _
                     Or TrnProcessType = EnumClass.TransProcessEnum.AccountEntry _
-                    Or (UpdateMode = EnumClass.DataUpdateEnum.InsertData _
+                    Or (UpdateMode = EnumClass.DataUpdateEnum.Insert _
                     And TrnProcessType = EnumClass.TransProcessEnum.Authorisation)) _
                     And Not PostOffLine Then 'if bank is not using post off line
                     With UtilityDetailsObj
@@ -568,7 +568,7 @@ Partial Public Class bDailyTransactions
                     .ScrollID = 0
                 End If
 
-                UpdateStatus = .InsertUpdateRecord(EnumClass.DataUpdateEnum.InsertData)
+                UpdateStatus = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
             End With
 
         Catch ex As Exception

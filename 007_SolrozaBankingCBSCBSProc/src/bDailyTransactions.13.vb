@@ -37,7 +37,7 @@ Partial Public Class bDailyTransactions
                                 If .MarkPaid(Me.ChequeNumber) Then
                                     ' The paid record is written only after the leaf is marked and
                                     ' the cheque book row is saved.
-                                    If .InsertUpdateRecord(DataUpdateEnum.Update_Mode) Then
+                                    If .InsertUpdateRecord(DataUpdateEnum.Update) Then
                                         objChqPaid = New bChequePaid
                                         objChqPaid.Acno = Me.AcNo
                                         objChqPaid.ChequeAlpha = chqAlpha
@@ -49,11 +49,11 @@ Partial Public Class bDailyTransactions
                                         ' series is updated rather than duplicated. Otherwise a
                                         ' new one is saved.
                                         If objChqPaid.GetRecord(Me.AcNo, Me.ChequeNumber, chqAlpha) Then
-                                            If objChqPaid.InsertUpdateRecord(DataUpdateEnum.Update_Mode) Then
+                                            If objChqPaid.InsertUpdateRecord(DataUpdateEnum.Update) Then
 
                                             End If
                                         Else
-                                            objChqPaid.InsertUpdateRecord(DataUpdateEnum.Save_Mode)
+                                            objChqPaid.InsertUpdateRecord(DataUpdateEnum.Insert)
                                         End If
                                     Else
                                         ' Reached when the leaf was marked but the cheque book row
@@ -76,7 +76,7 @@ Partial Public Class bDailyTransactions
                             chqAlpha = objLsChq.Series
 
                             If objLsChq.MarkPaid(Me.ChequeNumber) Then
-                                If objLsChq.InsertUpdateRecord(DataUpdateEnum.Update_Mode) Then
+                                If objLsChq.InsertUpdateRecord(DataUpdateEnum.Update) Then
                                     objChqPaid = New bChequePaid
                                     objChqPaid.Acno = Me.AcNo
                                     objChqPaid.ChequeAlpha = chqAlpha
@@ -86,7 +86,7 @@ Partial Public Class bDailyTransactions
 
                                     ' Unlike the cheque book path, a new paid record is always
                                     ' saved, with no check for an existing one.
-                                    objChqPaid.InsertUpdateRecord(DataUpdateEnum.Save_Mode)
+                                    objChqPaid.InsertUpdateRecord(DataUpdateEnum.Insert)
                                 End If
                             End If
                         End If

@@ -392,7 +392,7 @@ Partial Public Class bDailyTransactions
                         .Status = .Ind
                     End If
 
-                    If UpdateMode = DataUpdateEnum.UpdateData Then
+                    If UpdateMode = DataUpdateEnum.Update Then
                         If TrnProcessType = TransProcessEnum.Authorisation Then .Authorised = 1 : .RespondSupervisor = CStr(mvarSupervisor)
                         ' Deleting the payment clears the respond fields. It returns Ind and
                         ' Status to the issued state: 2 below 4, 1 otherwise.
@@ -405,7 +405,7 @@ Partial Public Class bDailyTransactions
                         End If
                     End If
                     ' A payment always updates the record and never inserts one.
-                    Result = .InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                    Result = .InsertUpdateRecord(DataUpdateEnum.Update)
                 End If
 
                 If VoucherType = VoucherTypesEnum.IBITIssue Then
@@ -419,7 +419,7 @@ Partial Public Class bDailyTransactions
                     End If
                     ' A new issue record starts unauthorised with Number 0. It is linked to the
                     ' voucher through DailyAuto.
-                    If UpdateMode = DataUpdateEnum.AddData Then
+                    If UpdateMode = DataUpdateEnum.Insert Then
                         .Authorised = 0
                         If CrDr < 4 Then .Ind = 2 Else .Ind = 1
                         .Status = .Ind
@@ -433,7 +433,7 @@ Partial Public Class bDailyTransactions
                         .CurrencyRate = mvarCurrencyRate
                     End If
 
-                    If UpdateMode = DataUpdateEnum.UpdateData Then
+                    If UpdateMode = DataUpdateEnum.Update Then
                         ' Deleting an issue keeps the record. It is marked authorised with status
                         ' 9 and the supervisor stamped. A cancel sets status 9 only.
                         If TrnProcessType = TransProcessEnum.Authorisation Or TrnProcessType = TransProcessEnum.Delete Then
@@ -458,7 +458,7 @@ Partial Public Class bDailyTransactions
                         If .CrDr < 4 Then .Ind = 4 Else .Ind = 3
                         .Status = .Ind
                     End If
-                    If UpdateMode = DataUpdateEnum.UpdateData Then
+                    If UpdateMode = DataUpdateEnum.Update Then
                         If TrnProcessType = TransProcessEnum.Authorisation Or TrnProcessType = TransProcessEnum.Delete Then
 
                             If TrnProcessType = TransProcessEnum.Authorisation Then
@@ -503,7 +503,7 @@ Partial Public Class bDailyTransactions
                     End If
 
                     ' A response always updates the record and never inserts one.
-                    Result = .InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                    Result = .InsertUpdateRecord(DataUpdateEnum.Update)
                 End If
 
                 ' The raised error is caught by the Catch below and rethrown through VSTLError.

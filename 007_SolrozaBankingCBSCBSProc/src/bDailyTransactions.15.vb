@@ -229,7 +229,7 @@ valid_233:
                 PassingIndicator = 9
             End If
             objTrnClg = New bClearingTransactions
-            lResult = InsertUpdateRecord(DataUpdateEnum.EditRecord)
+            lResult = InsertUpdateRecord(DataUpdateEnum.Update)
             If lResult = True Then
                 ' The comparison ignores case and surrounding spaces, so "usd " and "USD" count as
                 ' the same currency.
@@ -280,7 +280,7 @@ valid_233:
                                 .CurrencyCode = Me.CurrencyCode
                                 .CurrencyAmount = Me.CurrencyAmount
                                 .CurrencyRate = Me.CurrencyRate
-                                lResult = .InsertUpdateRecord(DataUpdateEnum.NewRecord)
+                                lResult = .InsertUpdateRecord(DataUpdateEnum.Insert)
                                 If lResult = False Then
                                     ' This replaces, rather than appends to, any earlier ErrorStr
                                     ' text.
@@ -321,7 +321,7 @@ valid_233:
                                 .CurrencyCode = Me.CurrencyCode
                                 .CurrencyAmount = Me.CurrencyAmount
                                 .CurrencyRate = Me.CurrencyRate
-                                lResult = .InsertUpdateRecord(DataUpdateEnum.NewRecord)
+                                lResult = .InsertUpdateRecord(DataUpdateEnum.Insert)
                             End With
                             If IRCharges > 0 And AccountNo > 0 Then
                                 lResult = GenerateIRChargesVouchers(Me.AcNo, AccountNo, Me.BranchCode, Me.Amount, IRCharges, lSupervisor, lAuthorisationNode, Me.TrnDate, Me.ChequeDate, Me.ChequeNumber)
@@ -422,7 +422,7 @@ ExitFunction:
                 If lResult = False Then
                     GoTo 10
                 End If
-                mvarUtilServiceTypeDesc = gStatisticsDescr(spStatictics.UtilityServices, .ServiceType)
+                mvarUtilServiceTypeDesc = gStatisticsDescr(iEnumClass.spStatictics.UtilityServiceTypes, .ServiceType)
             End With
 10:
             GetUtilityDetails = lResult

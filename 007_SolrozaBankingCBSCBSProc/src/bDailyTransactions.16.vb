@@ -66,7 +66,7 @@ Partial Public Class bDailyTransactions
 					End If
 				End If
 
-				ReturnValue = .InsertUpdateRecord(DataUpdateEnum.InsertDataMode)
+				ReturnValue = .InsertUpdateRecord(DataUpdateEnum.Insert)
 				If ReturnValue = False Then
 					ErrorStr = ErrorStr & " Cannot create new deposit Record|"
 					ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0241") & "|"
@@ -124,7 +124,7 @@ Partial Public Class bDailyTransactions
 				If pIsFDConversion = True Then
 					If .GetRecord(ConvFromAcNo, DepNo, 0, Nothing, 0, 0) Then
 						.Status = AccountStatusEnum.Closed
-						ReturnValue = .InsertUpdateRecord(DataUpdateEnum.UpdateDataMode)
+						ReturnValue = .InsertUpdateRecord(DataUpdateEnum.Update)
 						If ReturnValue = False Then
 							ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0243") & "|"
 						End If
@@ -154,7 +154,7 @@ Partial Public Class bDailyTransactions
 								.lngUserID = OperatorID
 								.dblAcNo = AcNo
 							Next
-							.Save(AcAddEditEnum.AddMode)
+							.Save(AcAddEditEnum.Add)
 						End If
 					End With
 				End If
@@ -168,7 +168,7 @@ Partial Public Class bDailyTransactions
 								.lngUserID = OperatorID
 								.dblAcNo = AcNo
 							Next
-							.Save(AcAddEditEnum.AddMode)
+							.Save(AcAddEditEnum.Add)
 						End If
 					End With
 				End If
@@ -182,7 +182,7 @@ Partial Public Class bDailyTransactions
 								.lngUserID = OperatorID
 								.dblAcNo = AcNo
 							Next
-							.Save(AcAddEditEnum.AddMode, False)
+							.Save(AcAddEditEnum.Add, False)
 						End If
 					End With
 				End If
@@ -210,7 +210,7 @@ Partial Public Class bDailyTransactions
 		Try
 			Status = True
 
-			If UpdateMode = DataUpdateEnum.UpdateDataMode Then
+			If UpdateMode = DataUpdateEnum.Update Then
 				If (mvarVoucherType = VoucherTypesEnum.FixedDepositRecurring) Or (mvarVoucherType = VoucherTypesEnum.FixedDepositDuringDay) Then
 					'' No new account will be created if not exists
 				Else
@@ -241,9 +241,9 @@ Partial Public Class bDailyTransactions
 			If Status Then
 				' During-day offline entries never change balances here.
 				If mvarOffLineInd <> OffLineIndEnum.DuringDayOffLine Then
-					If UpdateMode = DataUpdateEnum.InsertDataMode Then
+					If UpdateMode = DataUpdateEnum.Insert Then
 						Status = UpdateAccountsInsertMode()
-					ElseIf UpdateMode = DataUpdateEnum.UpdateDataMode Then
+					ElseIf UpdateMode = DataUpdateEnum.Update Then
 						Status = UpdateAccountsUpdateMode()
 					End If
 				End If
@@ -405,7 +405,7 @@ Partial Public Class bDailyTransactions
 												End If
 												' A failed rewrite of the deposit master raises an
 												' error instead of returning False.
-												Status = Accounts.DepositMaster.InsertUpdateRecord(DataUpdateEnum.UpdateDataMode)
+												Status = Accounts.DepositMaster.InsertUpdateRecord(DataUpdateEnum.Update)
 												If Status = False Then
 													Err.Raise(vbObjectError, g_modName, GetBusinessMessage(BusinessResource.TransResource, "Trn0245"))
 												End If
@@ -423,7 +423,7 @@ Partial Public Class bDailyTransactions
 											Case VoucherTypesEnum.FixedDepositConversion
 												If TrnProcessType = TransProcessEnum.UpdateAutho Then
 													Accounts.DepositMaster.Status = AccountStatusEnum.Closed
-													Status = Accounts.DepositMaster.InsertUpdateRecord(DataUpdateEnum.UpdateDataMode)
+													Status = Accounts.DepositMaster.InsertUpdateRecord(DataUpdateEnum.Update)
 												End If
 										End Select
 
@@ -502,7 +502,7 @@ Partial Public Class bDailyTransactions
 										' Rejecting an FD opening credit closes the deposit
 										' created when the entry was made.
 										.DepositMaster.Status = AccountStatusEnum.Closed
-										Status = .DepositMaster.InsertUpdateRecord(DataUpdateEnum.UpdateDataMode)
+										Status = .DepositMaster.InsertUpdateRecord(DataUpdateEnum.Update)
 										If Status = False Then
 											Err.Raise(vbObjectError, g_modName, GetBusinessMessage(BusinessResource.TransResource, "Trn0245"))
 										End If

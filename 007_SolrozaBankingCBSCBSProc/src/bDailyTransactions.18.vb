@@ -310,7 +310,7 @@ Partial Public Class bDailyTransactions
             MyNewDaily.DenominationFlag = 1
             MyNewDaily.SystemGenerated = 1
             ' A failed insert returns False without adding any message to ErrorStr.
-            If MyNewDaily.InsertUpdateRecord(DataUpdateEnum.InsertRecord) = False Then
+            If MyNewDaily.InsertUpdateRecord(DataUpdateEnum.Insert) = False Then
                 GenerateComm_ExchgVch = False
                 Exit Function
             End If

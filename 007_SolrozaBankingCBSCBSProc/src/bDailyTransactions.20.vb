@@ -392,7 +392,7 @@ Partial Public Class bDailyTransactions
                                 mvarAcNo = AcNo
 
 
-                                insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                                insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                                 ' The token is cleared after the first insert so the counter
                                 ' entries do not carry it.
                                 mvarTokenID = ""
@@ -411,7 +411,7 @@ Partial Public Class bDailyTransactions
                                             mvarVoucherType = VoucherTypesEnum.CashDep
                                         End If
 
-                                        insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                                        insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                                         mvarVoucherType = VoucherTypesEnum.CashDep
                                     ElseIf RemainAmtPayMode = 3 Then
                                         SavedAcNo = AcNo
@@ -435,7 +435,7 @@ Partial Public Class bDailyTransactions
                                             .RemmiterName = GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0280")
                                         End With
                                         If mvarAmount <> 0 Then
-                                            insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                                            insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                                         End If
                                         mvarVoucherType = VoucherTypesEnum.CashDep
                                         ' AcNo is put back because the remittance entry pointed
@@ -480,7 +480,7 @@ Partial Public Class bDailyTransactions
                                         Else
                                             mvarVoucherType = VoucherTypesEnum.CashDep
                                         End If
-                                        insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                                        insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                                         mvarVoucherType = VoucherTypesEnum.CashDep
                                     ElseIf RemainAmtPayMode = 3 Then
                                         SavedAcNo = AcNo
@@ -500,7 +500,7 @@ Partial Public Class bDailyTransactions
                                             .RemmiterName = GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0280")
                                         End With
                                         If mvarAmount <> 0 Then
-                                            insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                                            insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                                         End If
                                         mvarVoucherType = VoucherTypesEnum.CashDep
                                         AcNo = SavedAcNo
@@ -517,7 +517,7 @@ Partial Public Class bDailyTransactions
                                 mvarCrDr = TransactionNatureEnum.Debit
                                 mvarTrnType = tmpTranCode
                                 mvarVoucherType = VoucherTypesEnum.CashDep
-                                insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                                insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                             End If
                         End If
                     Else 'Insert Updated record
@@ -609,7 +609,7 @@ Partial Public Class bDailyTransactions
                             mvarCrDr = TransactionNatureEnum.Debit
                             mvarTrnType = 3
 
-                            insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                            insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                             If GetBankNature() = BankNatureEnum.CoopSanchayanPatra Then
                                 mvarAmount = mPenalInttoPay
                             End If
@@ -622,7 +622,7 @@ Partial Public Class bDailyTransactions
                             mvarCrDr = TransactionNatureEnum.Credit
                             mvarTrnType = 3
 
-                            insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                            insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
 
                             'insert current AC entry
                             mvarAcNo = TmpAcNo
@@ -643,7 +643,7 @@ Partial Public Class bDailyTransactions
                             mvarCrDr = TransactionNatureEnum.Debit
                             mvarTrnType = 3
 
-                            insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                            insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
 
                             mvarAcNo = PenalIntAC
                             mvarDepositNumber = 0
@@ -651,7 +651,7 @@ Partial Public Class bDailyTransactions
                             mvarCrDr = TransactionNatureEnum.Credit
                             mvarTrnType = 3
 
-                            insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                            insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
 
                             'insert current AC entry
                             mvarAcNo = TmpAcNo
@@ -713,7 +713,7 @@ Partial Public Class bDailyTransactions
                             mvarAcNo = IIf(mutualFundInterestPayableAc = mpremcipal, TmpAcNo, mutualFundInterestPayableAc) 'InterestPayableAc
                         End If
                         mvarParticulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0283"), CStr(TmpAcNo), CStr(TmpDepNo))
-                        insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                        insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
 
                         'When a separate interest payable account exists, an extra txn is carried under prov txn type 26
                         If mutualFundInterestPayableAc <> 0 And mutualFundInterestPayableAc <> mpremcipal Then
@@ -723,7 +723,7 @@ Partial Public Class bDailyTransactions
                                 mvarAcNo = TmpAcNo
                                 mvarVoucherType = VoucherTypesEnum.CashDep
                                 mvarParticulars = GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0284")
-                                insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                                insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                             End If
                         End If
 
@@ -770,7 +770,7 @@ Partial Public Class bDailyTransactions
                                 mvarAcNo = IIf(mutualFundInterestPayableAc = mpremcipal, TmpAcNo, mutualFundInterestPayableAc) 'InterestPayableAc
                             End If
                             mvarParticulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0285"), CStr(TmpAcNo), CStr(TmpDepNo))
-                            insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                            insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                             mvarTokenID = ""
                             If insertStat Then
                                 If RemainAmtPayMode = 2 Then
@@ -783,7 +783,7 @@ Partial Public Class bDailyTransactions
                                         mvarVoucherType = VoucherTypesEnum.CashDep
                                     End If
                                     mvarParticulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0669"), CStr(TmpAcNo), CStr(TmpDepNo))
-                                    insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                                    insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                                     mvarVoucherType = VoucherTypesEnum.CashDep
                                 ElseIf RemainAmtPayMode = 3 Then
                                     SavedAcNo = AcNo
@@ -802,7 +802,7 @@ Partial Public Class bDailyTransactions
                                         .RemmiterName = GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0280")
                                     End With
                                     If mvarAmount <> 0 Then
-                                        insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                                        insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                                     End If
                                     mvarVoucherType = VoucherTypesEnum.CashDep
                                     AcNo = SavedAcNo
@@ -823,7 +823,7 @@ Partial Public Class bDailyTransactions
                             mvarAcNo = TmpAcNo
                             mvarVoucherType = VoucherTypesEnum.CashDep
                             mvarParticulars = GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0287")
-                            insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                            insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                         End If
 
                     Else
@@ -860,7 +860,7 @@ Partial Public Class bDailyTransactions
                                 mvarDepositNumber = IIf(mutualFundInterestPayableAc = mpremcipal, TmpDepNo, 0)
                             End If
                             mvarParticulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0285"), CStr(TmpAcNo), CStr(TmpDepNo))
-                            insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                            insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                             mvarTokenID = ""
                             If insertStat Then
                                 If RemainAmtPayMode = 2 Then
@@ -874,7 +874,7 @@ Partial Public Class bDailyTransactions
                                     End If
                                     mvarDepositNumber = 0
                                     mvarParticulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0669"), CStr(TmpAcNo), CStr(TmpDepNo))
-                                    insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                                    insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                                     mvarVoucherType = VoucherTypesEnum.CashDep
                                 ElseIf RemainAmtPayMode = 3 Then
                                     SavedAcNo = AcNo
@@ -893,7 +893,7 @@ Partial Public Class bDailyTransactions
                                         .RemmiterName = GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0280")
                                     End With
                                     If mvarAmount <> 0 Then
-                                        insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                                        insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                                     End If
                                     mvarVoucherType = VoucherTypesEnum.CashDep
                                     AcNo = SavedAcNo
@@ -931,7 +931,7 @@ Partial Public Class bDailyTransactions
                                 mvarAcNo = TmpAcNo
                                 mvarVoucherType = VoucherTypesEnum.CashDep
                                 mvarParticulars = GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0287")
-                                insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                                insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                             End If
                         Else
                             If mutualFundInterestPayableAc <> 0 And mutualFundInterestPayableAc <> mpremcipal Then
@@ -945,7 +945,7 @@ Partial Public Class bDailyTransactions
                                     mvarAcNo = TmpAcNo
                                     mvarVoucherType = VoucherTypesEnum.CashDep
                                     mvarParticulars = GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0287")
-                                    insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                                    insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                                 End If
                             End If
                         End If
@@ -1000,7 +1000,7 @@ Partial Public Class bDailyTransactions
                     End If
 
                     ' The instalment path returns whatever the deposit master update returns.
-                    SaveDepositTransaction = .InsertUpdateRecord(DataUpdateEnum.Updating)
+                    SaveDepositTransaction = .InsertUpdateRecord(DataUpdateEnum.Update)
                     GoTo Exit_Sub
                 End If
 
@@ -1041,14 +1041,14 @@ Partial Public Class bDailyTransactions
                         mvarAcNo = TmpAcNo
                         mvarDepositNumber = TmpDepNo
                         mvarTrnType = 3
-                        insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                        insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                     Else
                         mvarAcNo = mutualFundInterestPayableAc
                         mvarTrnType = 3
-                        insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                        insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                         mvarAcNo = TmpAcNo
                         mvarTrnType = 26
-                        insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                        insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                     End If
 
                     mvarVoucherType = TmpTranType
@@ -1074,7 +1074,7 @@ Partial Public Class bDailyTransactions
                         mvarAuto = 0 'Auto Txn
                         mvarVoucherType = VoucherTypesEnum.CashDep
 
-                        insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                        insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                         mvarVoucherType = TmpTranType
                     End If
 
@@ -1120,7 +1120,7 @@ Partial Public Class bDailyTransactions
                             If mvarAmount > 0 Then
                                 mvarAuto = 0 'Auto Txn
                                 mvarVoucherType = VoucherTypesEnum.CashDep
-                                insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                                insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                                 mvarVoucherType = TmpTranType
                                 GoTo Post_DebitToAccount
                             End If
@@ -1129,7 +1129,7 @@ Partial Public Class bDailyTransactions
                         If mvarAmount > 0 Then
                             mvarAuto = 0 'Auto Txn
                             mvarVoucherType = VoucherTypesEnum.CashDep
-                            insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                            insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                             mvarVoucherType = TmpTranType
                         End If
                         mvarTokenID = ""
@@ -1147,7 +1147,7 @@ Partial Public Class bDailyTransactions
                                 mvarAuto = 0 'Auto Txn
                                 mvarVoucherType = VoucherTypesEnum.CashDep
 
-                                insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                                insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                                 mvarVoucherType = TmpTranType
                             End If
                             mvarParticulars = ""
@@ -1163,7 +1163,7 @@ Post_DebitToAccount:
                             mvarAuto = 0     'Auto Txn
                             mvarVoucherType = VoucherTypesEnum.CashDep
 
-                            insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                            insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                             mvarVoucherType = TmpTranType
                         End If
                     End If
@@ -1202,23 +1202,23 @@ Post_DebitToAccount:
                                         mvarAcNo = TmpAcNo
                                         mvarDepositNumber = TmpDepNo
                                         mvarTrnType = 21
-                                        insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                                        insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                                     Else
 
                                         mvarAcNo = mutualFundInterestPayableAc
                                         mvarTrnType = 21
-                                        insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                                        insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
 
                                         mvarAcNo = TmpAcNo
                                         mvarDepositNumber = TmpDepNo
                                         mvarTrnType = 26
-                                        insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                                        insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                                     End If
 
                                     mvarTrnType = 21
                                     mvarCrDr = TransactionNatureEnum.Credit
                                     mvarAcNo = mutualFundInterestPaidAc
-                                    insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                                    insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                                 End If
 
                                 mvarAcNo = TmpAcNo
@@ -1367,7 +1367,7 @@ Post_DebitToAccount:
                                 mvarDepositNumber = 0
                             End If
 
-                            insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                            insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                             If srctype <> 0 Then
                                 mvarDepositNumber = srctype
                             End If
@@ -1392,7 +1392,7 @@ Post_DebitToAccount:
                                         mvarDepositNumber = 0
                                     End If
 
-                                    insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                                    insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                                     If srctype <> 0 Then
                                         mvarDepositNumber = srctype
                                     End If
@@ -1459,7 +1459,7 @@ Post_DebitToAccount:
                                 End If
                                 'If mvarAmount is zero then it is not saved again
                                 If mvarAmount <> 0 Then
-                                    insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                                    insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                                 End If
 
                                 If srctype <> 0 Then
@@ -1518,7 +1518,7 @@ Post_DebitToAccount:
                                     'Ref, Deposit Ac. No. / Depo. No.- Excess IT Payment
                                     mvarParticulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0292"), CStr(TmpAcNo))
                                     If mvarAmount <> 0 Then
-                                        insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                                        insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                                     End If
                                     mvarVoucherType = VoucherTypesEnum.CashDep
                                 ElseIf RemainAmtPayMode = 3 Then 'Transaction against a TB A/c No
@@ -1544,7 +1544,7 @@ Post_DebitToAccount:
                                             .Favouring = mAcName
                                             .RemmiterName = GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0280")
                                         End With
-                                        insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                                        insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                                     End If
                                     mvarVoucherType = VoucherTypesEnum.CashDep
                                     AcNo = SavedAcNo
@@ -1573,7 +1573,7 @@ Post_DebitToAccount:
 
                         mvarDepositNumber = TmpDepNo
 
-                        insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                        insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
 
                         If RemainAmtPayMode <> 1 Then
                             If insertStat Then
@@ -1617,7 +1617,7 @@ Post_DebitToAccount:
                                 End If
                                 If mvarAmount <> 0 Then
 
-                                    insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                                    insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
 
                                 End If
                             End If
@@ -1677,7 +1677,7 @@ Post_DebitToAccount:
                                     End If
                                 End If
                                 If mvarAmount <> 0 Then
-                                    insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                                    insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                                 End If
                                 mvarTokenID = ""
 
@@ -1741,7 +1741,7 @@ Post_DebitToAccount:
                 End If
                 ' The deposit master is written once here, after all the in-memory changes above;
                 ' the vouchers before it are already inserted.
-                insertStat = .InsertUpdateRecord(DataUpdateEnum.Updating)
+                insertStat = .InsertUpdateRecord(DataUpdateEnum.Update)
             End With 'myAccount.DepositMaster
             mvarTokenID = ""
             mvarVoucherType = VoucherTypesEnum.CashDep
@@ -1766,7 +1766,7 @@ Post_DebitToAccount:
                         mvarTokenID = tmpTokenID
                         If mvarAmount > 0 Then
                             mvarAuto = 0
-                            insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                            insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                         End If
                         mvarTokenID = ""
                     End If
@@ -1792,7 +1792,7 @@ Post_DebitToAccount:
                             mvarLedgerNumber = myAccount.Ledger
 
                             mvarAuto = 0         'remove automatic txn for od ac
-                            insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                            insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                         End If
                     End If
                 End If
@@ -1821,13 +1821,13 @@ Post_DebitToAccount:
                         If CBool(mvarInterestCreditToPayable) Then
                             mvarAmount = mvarInterestCreditToPayable
                             mvarAuto = 0
-                            insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                            insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                         End If
 
                         If mvarExcessInterestCreditToPayable <> 0 Then
                             mvarAmount = mvarExcessInterestCreditToPayable
                             mvarAuto = 0
-                            insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                            insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                         End If
 
                     End If
@@ -1875,7 +1875,7 @@ Post_DebitToAccount:
                                 ' skipping the repeat debit and the P&L debit below.
                                 If mvarAmount > 0 Then
                                     mvarAuto = 0 'Auto Txn
-                                    insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                                    insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                                     mvarTokenID = ""
                                     GoTo Post_ExcessIntPayable
                                 Else
@@ -1892,14 +1892,14 @@ Post_DebitToAccount:
                                     mvarAmount = mAvailBal
                                     If mvarAmount > 0 Then
                                         mvarAuto = 0 'Auto Txn
-                                        insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                                        insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                                     End If
                                     mvarAmount = mvarInterestDebitToPayable - mAvailBal
                                 Else
                                     mvarAmount = mvarInterestDebitToPayable
                                     If mvarAmount > 0 Then
                                         mvarAuto = 0 'Auto Txn
-                                        insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                                        insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                                     End If
                                 End If
                                 mvarTokenID = ""
@@ -1916,7 +1916,7 @@ Post_DebitToAccount:
                         End If
                         If mvarAmount > 0 Then
                             mvarAuto = 0 'Auto Txn
-                            insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                            insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                         End If
                         mvarTokenID = ""
 
@@ -1926,7 +1926,7 @@ Post_DebitToAccount:
                             mvarAmount = mvarInterestCreditToPL
                             If mvarAmount > 0 Then
                                 mvarAuto = 0 'Auto Txn
-                                insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                                insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                             End If
                         End If
 
@@ -1947,7 +1947,7 @@ Post_ExcessIntPayable:
                             mvarAmount = mvarExcessInterestDebitToPayable
                             If mvarAmount > 0 Then
                                 mvarAuto = 0 'Auto Txn
-                                insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                                insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                             End If
                             mvarTokenID = ""
                         End If
@@ -1969,13 +1969,13 @@ Post_ExcessIntPayable:
                             mvarAmount = mvarInterestProvisionCreditToPayable
                             mvarAuto = 0
                             mvarVoucherType = VoucherTypesEnum.CashDep
-                            insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                            insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                             ' A provision credit to the payable GL is mirrored by a debit to the
                             ' deposit itself.
                             mvarCrDr = TransactionNatureEnum.Debit
                             mvarAcNo = TmpAcNo
                             mvarDepositNumber = TmpDepNo
-                            insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                            insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                         End If
 
                         If mvarInterestProvisionDebitToPayable <> 0 Then
@@ -1983,7 +1983,7 @@ Post_ExcessIntPayable:
                             mvarAmount = mvarInterestProvisionDebitToPayable
                             mvarAuto = 0
                             mvarVoucherType = VoucherTypesEnum.CashDep
-                            insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                            insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                         End If
                     End If
                 End If
@@ -2003,7 +2003,7 @@ Post_ExcessIntPayable:
                         mvarLedgerNumber = myAccount.Ledger
                         mvarAuto = 0
                         mvarVoucherType = VoucherTypesEnum.CashDep
-                        insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                        insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                     End If
                 End If
             End If
@@ -2031,28 +2031,28 @@ Post_ExcessIntPayable:
                             mvarCrDr = TransactionNatureEnum.Credit
                             mvarAmount = mvarInterestCreditToPL
                             mvarAuto = 0 'Auto Txn
-                            insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                            insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                         End If
 
                         If mvarInterestDebitToPL <> 0 Then
                             mvarCrDr = TransactionNatureEnum.Debit
                             mvarAmount = mvarInterestDebitToPL
                             mvarAuto = 0 'Auto Txn
-                            insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                            insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                         End If
 
                         If mvarInterestProvisionCreditToPL <> 0 Then
                             mvarCrDr = TransactionNatureEnum.Credit
                             mvarAmount = mvarInterestProvisionCreditToPL
                             mvarAuto = 0 'Auto Txn
-                            insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                            insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                         End If
 
                         If mvarInterestProvisionDebitToPL <> 0 Then
                             mvarCrDr = TransactionNatureEnum.Debit
                             mvarAmount = mvarInterestProvisionDebitToPL
                             mvarAuto = 0 'Auto Txn
-                            insertStat = InsertUpdateRecord(DataUpdateEnum.Adding)
+                            insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                         End If
                     End If
                 End If

@@ -285,7 +285,7 @@ Partial Public Class bDailyTransactions
             ' And binds tighter than Or here, so this block runs for a main transaction in any
             ' mode, but for a provision only when adding. Offline posting skips it either way.
             If CType(mvarVoucherType, Integer) = 156 And _
-               (TrnProcessType = TransProcessEnum.TP_MainTransaction Or TrnProcessType = TransProcessEnum.tpProvision And UpdateMode = DataUpdateEnum.dAdd) _
+               (TrnProcessType = TransProcessEnum.TP_MainTransaction Or TrnProcessType = TransProcessEnum.tpProvision And UpdateMode = DataUpdateEnum.Insert) _
                               And PostOffLine = False Then
 
                 ' The locker record takes its account, branch, auto number and date from this
@@ -403,7 +403,7 @@ Partial Public Class bDailyTransactions
                         IBIT.CurrencyAmount = CType(pAmount(i), Decimal)
                         IBIT.Status = 10
                         IBIT.IssueOperator = issueOpr
-                        IBIT.InsertUpdateRecord(DataUpdateEnum.dAdd)
+                        IBIT.InsertUpdateRecord(DataUpdateEnum.Insert)
                     End If
                 End With
             Next
@@ -413,7 +413,7 @@ Partial Public Class bDailyTransactions
             If IBIT.GetRecord(pBranchCode, pCode, pyear, pNumber, pIBITorg) Then
                 IBIT.IsEntrySplit = 2
                 IBIT.IssueOperator = issueOpr
-                If IBIT.InsertUpdateRecord(DataUpdateEnum.dUpdate) Then
+                If IBIT.InsertUpdateRecord(DataUpdateEnum.Update) Then
                     Me.SaveAll()
                 End If
             End If
@@ -438,7 +438,7 @@ Partial Public Class bDailyTransactions
                 .DepositNumber = DepositNumber
                 ' Returns the insert result, keyed by the transaction's auto number, date, branch,
                 ' account and deposit number.
-                MakeEntryInTrnPassBook = .InsertUpdateRecord(DataUpdateEnum.dAdd)
+                MakeEntryInTrnPassBook = .InsertUpdateRecord(DataUpdateEnum.Insert)
             End With
 
         Catch ex As Exception

@@ -90,7 +90,7 @@ Partial Public Class bDailyTransactions
             End If
 
             ' Update the one reversal from the Original Account Number
-            bRtn = Me.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.AddCase)
+            bRtn = Me.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert)
 
             If bRtn = True Then
                 strAuto = CStr(Me.TrnAuto)
@@ -111,7 +111,7 @@ Partial Public Class bDailyTransactions
                 ' particulars, value date and transaction date.
                 Me.TrnAuto = 0
                 Me.TrnProcessType = Enums.EnumClass.TransProcessEnum.UnusualTransaction   ' Force post
-                bRtn = Me.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.AddCase)
+                bRtn = Me.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert)
                 If bRtn = False Then
                     ErrorStr = GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0355")
                     GoTo Cleanup
@@ -277,7 +277,7 @@ Cleanup:
                     Me.VoucherType = Enums.EnumClass.VoucherTypesEnum.NDCReject
                     Me.VoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.NDCTransfer
 
-                    blnRtn = Me.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.AddCase)
+                    blnRtn = Me.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert)
 
                     If blnRtn = False Then
                         MakeEntryOFNormalAsciiData = False
@@ -373,7 +373,7 @@ Cleanup:
             Me.VoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.Accounting
             Me.VoucherType = Enums.EnumClass.VoucherTypesEnum.Transfer
 
-            If Me.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.AddCase) = True Then
+            If Me.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert) = True Then
                 RaiseEvent NotifyEventMsg(String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0361"), Me.TrnAuto, pInwdChgAmt)) 'Charges Reversal Voucher: & .TrnAuto & Amount: & pInwdChgAmt & generated successfully.')
                 Me.AcNo = dblPLAcno
                 Me.CrDr = Enums.EnumClass.TransactionNatureEnum.TransferCredit
@@ -382,7 +382,7 @@ Cleanup:
                 Me.Particulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0362"), dblAcNo, Me.TrnAuto)
                 Me.AuthorisationTime = Now ' This is done to easy display in the slip.
                 Me.TrnProcessType = Enums.EnumClass.TransProcessEnum.SystemGeneratedTransaction
-                If Me.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.AddCase) = True Then
+                If Me.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert) = True Then
                     RaiseEvent NotifyEventMsg(String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0363"), Me.TrnAuto, Enums.EnumClass.PassingIndTrnEnum.OtherBranchCHG)) 'Charges Passing Voucher: & .TrnAuto & is passed under & CH & Other Branch Charges.')
                 Else
                     GenerateIRChargesVouchers = False

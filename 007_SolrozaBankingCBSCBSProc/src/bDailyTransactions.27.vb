@@ -57,7 +57,7 @@ Partial Public Class bDailyTransactions
                     ' Offline posting and non-authorise runs skip the insert, but bRetVal stays
                     ' True so the balance update below can still run.
                     If TrnProcessType = EnumClass.TransProcessEnum.Authorise And Not PostOffLine Then
-                        bRetVal = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Save)
+                        bRetVal = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                     Else
                         bRetVal = True
                     End If
@@ -169,7 +169,7 @@ Partial Public Class bDailyTransactions
 
                             ' The loan record is saved before the disbursement schedule is
                             ' refreshed.
-                            bRetVal = Accounts.LoanDetails.InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateLoan)
+                            bRetVal = Accounts.LoanDetails.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                             If mvarVoucherType = EnumClass.VoucherTypesEnum.Loanac Then
                                 bRetVal = UpdateDisbursementSchedule()
                             End If

@@ -63,7 +63,7 @@ Partial Public Class bDailyTransactions
                 CurrencyCode = actype.GetAcCurrency(dblOrgAcno)
                 CurrencyAmount = crTrnAmt
 
-                blnReturn = InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.InsertData)
+                blnReturn = InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert)
                 If blnReturn Then
                     RaiseEvent NotifyEventMsg(String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0384"), TrnAuto))
                 Else
@@ -79,7 +79,7 @@ Partial Public Class bDailyTransactions
                     .ScrollID = ScrollID
                     .Status = 1
                 End With
-                UpdateSpecialTransaction(EnumClass.DataUpdateEnum.InsertData)
+                UpdateSpecialTransaction(EnumClass.DataUpdateEnum.Insert)
 
                 ' Only these fields change for the debit leg. Branch, transaction date, cheque
                 ' date, operator, entry node and currency are carried over from the credit leg.
@@ -151,9 +151,9 @@ Partial Public Class bDailyTransactions
                     End If
                     Authorised = 0
                     TrnProcessType = Enums.EnumClass.TransProcessEnum.TrnAuthentication
-                    blnReturn = InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.InsertData)
+                    blnReturn = InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert)
                 Else
-                    blnReturn = InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.InsertData)
+                    blnReturn = InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert)
                 End If
 
                 If blnReturn Then
@@ -166,7 +166,7 @@ Partial Public Class bDailyTransactions
                         .ScrollID = ScrollID
                         .Status = 1
                     End With
-                    UpdateSpecialTransaction(EnumClass.DataUpdateEnum.InsertData)
+                    UpdateSpecialTransaction(EnumClass.DataUpdateEnum.Insert)
                 Else
                     blnReturn = False
                     RaiseEvent NotifyEventMsg(GetBusinessMessage(BusinessResource.TransResource, "Trn0357"))
@@ -175,7 +175,7 @@ Partial Public Class bDailyTransactions
                 ' inserted.
                 If blnReturn Then
                     objTrnloandtl.Status = 1
-                    objTrnloandtl.InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateData)
+                    objTrnloandtl.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                 End If
 
             End If

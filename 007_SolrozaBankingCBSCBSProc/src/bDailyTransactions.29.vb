@@ -108,7 +108,7 @@ Partial Public Class bDailyTransactions
                 End If
                 Me.VoucherTakenFrom = EnumClass.ModuleTypesEnum.TERM_LOANS
                 Me.ChequeDate = vrWorkDate
-                booRetVal = InsertUpdateRecord(EnumClass.DataUpdateEnum.INSERTDATA)
+                booRetVal = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                 If booRetVal = True Then
                     'Notify the insertion success
                     LgTrnScroll = Me.TrnAuto 'Store scroll no and reuse the member variable
@@ -132,7 +132,7 @@ Partial Public Class bDailyTransactions
                     .ScrollID = ScrollID
                     .Status = EnumClass.TransStatus.Reversed
                 End With
-                UpdateSpecialTransaction(EnumClass.DataUpdateEnum.INSERTDATA)
+                UpdateSpecialTransaction(EnumClass.DataUpdateEnum.Insert)
 
                 If (loanAcno > 0) Then
                     ' TrnAuto is cleared so the second leg does not carry the first leg's number,
@@ -160,7 +160,7 @@ Partial Public Class bDailyTransactions
                         Me.Particulars = String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0394"), LgTrnScroll)
                     End If
 
-                    booRetVal = InsertUpdateRecord(EnumClass.DataUpdateEnum.INSERTDATA)
+                    booRetVal = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                     ' From here booRetVal holds only the second leg's result. That result decides
                     ' the status update below and the return value.
                     If booRetVal = True Then
@@ -175,7 +175,7 @@ Partial Public Class bDailyTransactions
                 If booRetVal = True Then
                     'Mark the loan detail table for the given rep no and date
                     objRep.Status = EnumClass.TransStatus.Reversed
-                    objRep.InsertUpdateRecord(EnumClass.DataUpdateEnum.MODIFYDATA)
+                    objRep.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                 End If
             End If
             MarkLoanInt_Pen_ChgReversal = booRetVal
@@ -291,7 +291,7 @@ Partial Public Class bDailyTransactions
             End If
             Me.VoucherTakenFrom = CBS.Enums.EnumClass.ModuleTypesEnum.TERM_LOANS
             Me.ChequeDate = vrWorkDate
-            NoErr = InsertUpdateRecord(EnumClass.DataUpdateEnum.INSERTDATA)
+            NoErr = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
             If NoErr = True Then
                 'Notify the insertion success
                 LgTrnScroll = Me.TrnAuto 'Store scroll no and reuse the member variable
@@ -316,7 +316,7 @@ Partial Public Class bDailyTransactions
             TrnProcessType = CBS.Enums.EnumClass.TransProcessEnum.AUTHORISATION
 
 
-            NoErr = InsertUpdateRecord(EnumClass.DataUpdateEnum.INSERTDATA)
+            NoErr = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
             If NoErr = True Then
                 'Notify the insertion success
                 LgTrnScroll = Me.TrnAuto 'Store scroll no and reuse the member variable
@@ -338,7 +338,7 @@ Partial Public Class bDailyTransactions
 
                 .Status = EnumClass.TransStatus.Reversed
             End With
-            UpdateSpecialTransaction(EnumClass.DataUpdateEnum.INSERTDATA)
+            UpdateSpecialTransaction(EnumClass.DataUpdateEnum.Insert)
 
             '----Reinsert the record with type  -type 1
             ' with status (spl tran table)-1
@@ -368,7 +368,7 @@ Partial Public Class bDailyTransactions
                 ElseIf (intLoanInd = 3) Then
                     Particulars = String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0394"), LgTrnScroll)
                 End If
-                NoErr = InsertUpdateRecord(EnumClass.DataUpdateEnum.INSERTDATA)
+                NoErr = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                 If NoErr = True Then
                     'Notify the success
                     RaiseEvent NotifyEventMsg(String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0395"), TrnAuto))
@@ -460,7 +460,7 @@ Partial Public Class bDailyTransactions
                 Me.Particulars = String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0397"), lgOrgRecNo) & "|"
                 Me.ChequeDate = vrWorkDate
                 Me.TrnProcessType = CBS.Enums.EnumClass.TransProcessEnum.DEALING
-                booRetVal = InsertUpdateRecord(EnumClass.DataUpdateEnum.INSERTDATA)
+                booRetVal = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                 If booRetVal = True Then
                     'Notify the insertion success
                     RaiseEvent NotifyEventMsg(String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0384"), TrnAuto))
@@ -480,7 +480,7 @@ Partial Public Class bDailyTransactions
                     .Status = EnumClass.TransStatus.Reversed
                     .ScrollID = ScrollID
                 End With
-                UpdateSpecialTransaction(EnumClass.DataUpdateEnum.INSERTDATA)
+                UpdateSpecialTransaction(EnumClass.DataUpdateEnum.Insert)
 
                 'cr the newly disburse loan acno and dr the original disb. ac. number
                 TrnAuto = 0
@@ -490,7 +490,7 @@ Partial Public Class bDailyTransactions
                 Me.VoucherType = CBS.Enums.EnumClass.VoucherTypesEnum.DISBURSEMENT_CHARGES
                 Me.Particulars = String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0398"), lgOrgRecNo, dblOrgAcno)
                 Me.TrnProcessType = EnumClass.TransProcessEnum.DEALING
-                booRetVal = InsertUpdateRecord(EnumClass.DataUpdateEnum.INSERTDATA)
+                booRetVal = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
 
                 'Raise the insertion success
                 If booRetVal = True Then
@@ -508,7 +508,7 @@ Partial Public Class bDailyTransactions
                         .Status = EnumClass.TransStatus.Reversed
                         .ScrollID = ScrollID
                     End With
-                    UpdateSpecialTransaction(EnumClass.DataUpdateEnum.INSERTDATA)
+                    UpdateSpecialTransaction(EnumClass.DataUpdateEnum.Insert)
                 Else
                     MarkLoanPrincipleReversal = False
                     RaiseEvent NotifyEventMsg(GetBusinessMessage(BusinessResource.TransResource, "Trn0357")) 'Error in transaction
@@ -517,7 +517,7 @@ Partial Public Class bDailyTransactions
                 'Mark the loan detail table
                 If (MarkLoanPrincipleReversal = True) Then
                     objRep.Status = EnumClass.TransStatus.Reversed
-                    objRep.InsertUpdateRecord(EnumClass.DataUpdateEnum.MODIFYDATA)
+                    objRep.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                 End If
             End If  'If (objRep.GetRecord(vrOrgTrnDate, lgOrgRecNo, lgBranchId) = True) Then
             'Create the special tran row with particulars field contains repaydet

@@ -1,6 +1,6 @@
 Option Strict Off
 Option Explicit On
-Imports iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports Solroza.Banking.CBS.Enums
 Imports System.Transactions
 Imports Solroza.Banking.CBS.CBSData

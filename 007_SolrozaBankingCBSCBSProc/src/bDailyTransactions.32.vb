@@ -47,7 +47,7 @@ Partial Public Class bDailyTransactions
                     ' as OthPayCrAuto, alongside OthPayDrAuto set from the deleted transaction.
                     OthPayCrAuto = TrnAuto
                     Status = ETransactionStatus.Authorized
-                    InsertUpdateRecord(EnumClass.DataUpdateEnum.eUpdate)
+                    InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                 Else
                     IsSuccess = False
                 End If
@@ -69,7 +69,7 @@ Partial Public Class bDailyTransactions
                         iCurrentTrnAuto = TrnAuto
                         If GetRecord(BranchCode, TrnDate, ioth, Nothing, Nothing) Then
                             Status = ETransactionStatus.Authorized
-                            InsertUpdateRecord(EnumClass.DataUpdateEnum.eUpdate)
+                            InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                         End If
                     End If
                 End If
@@ -396,7 +396,7 @@ Partial Public Class bDailyTransactions
                 .TenderDepositName = myAccount.DepositMaster.TenderDepositName
                 ' The function returns the insert result, so False means the new deposit record
                 ' was not written.
-                InsertDepositTransWithOldDepValues = .InsertUpdateRecord(EnumClass.DataUpdateEnum.eInsert)
+                InsertDepositTransWithOldDepValues = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
 
             End With
             oDep = Nothing

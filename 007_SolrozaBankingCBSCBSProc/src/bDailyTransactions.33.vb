@@ -141,7 +141,7 @@ Partial Public Class bDailyTransactions
                     .TenderDepositName = clsDepTrn.TenderDepositName
                     ' Only the result of the last write in this function is returned, so a failed
                     ' master update is hidden if a later insert succeeds.
-                    ReverseTDRDFull_PartPaymentWhenDelete = .InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateData)
+                    ReverseTDRDFull_PartPaymentWhenDelete = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                 End With
 
                 '*****Since we need to remove modifications done during Part/Full payment in DepositMaster, We need to reload the data from DepositTransaction
@@ -163,7 +163,7 @@ Partial Public Class bDailyTransactions
                                 TrnProcessType = EnumClass.TransProcessEnum.AcceptDeleteRequest
                                 CorrectionOperator = pDelOpr
                                 Status = 1
-                                ReverseTDRDFull_PartPaymentWhenDelete = InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateData)
+                                ReverseTDRDFull_PartPaymentWhenDelete = InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                             End If
                         End If
                         ' The type 51 entry is built on this object's current properties. Only the
@@ -179,7 +179,7 @@ Partial Public Class bDailyTransactions
                         DeleteFlag = 1
                         Particulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0221"), vCAAuto(0))
                         TrnProcessType = EnumClass.TransProcessEnum.AcceptDeleteRequest
-                        ReverseTDRDFull_PartPaymentWhenDelete = InsertUpdateRecord(EnumClass.DataUpdateEnum.InsertData)
+                        ReverseTDRDFull_PartPaymentWhenDelete = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                     Next
                 End If
 
@@ -262,7 +262,7 @@ Partial Public Class bDailyTransactions
                 End If
                 With myAccount
                     .DepositMaster.Status = 9 'UnMarkDeletion
-                    DeleteTDTransactions = .DepositMaster.InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateData)
+                    DeleteTDTransactions = .DepositMaster.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                 End With
             End If
         Catch ex As Exception
@@ -350,7 +350,7 @@ Partial Public Class bDailyTransactions
                             .DailyAuto = TrnAuto
                             .DueInterest = Amount
                             .TrnDate = TrnDate
-                            UpdateLoanIntDetails = .InsertUpdateRecord(EnumClass.DataUpdateEnum.InsertData)
+                            UpdateLoanIntDetails = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                         End With
                     ElseIf (CrDr >= EnumClass.TransactionNatureEnum.CashVoucher) And (VoucherType = EnumClass.VoucherTypesEnum.CollectionOverDue) And (VoucherTakenFrom = EnumClass.ModuleTypesEnum.Loan) And (TrnType = 26) Then
                         bLoanIntDtls = New bTrnLoanDetails
@@ -360,7 +360,7 @@ Partial Public Class bDailyTransactions
                             .DailyAuto = TrnAuto
                             .DuePenal = Amount
                             .TrnDate = TrnDate
-                            UpdateLoanIntDetails = .InsertUpdateRecord(EnumClass.DataUpdateEnum.InsertData)
+                            UpdateLoanIntDetails = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                         End With
                     End If
                 Else
@@ -372,7 +372,7 @@ Partial Public Class bDailyTransactions
                             .DailyAuto = TrnAuto
                             .DueInterest = Amount
                             .TrnDate = TrnDate
-                            UpdateLoanIntDetails = .InsertUpdateRecord(EnumClass.DataUpdateEnum.InsertData)
+                            UpdateLoanIntDetails = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                         End With
                     ElseIf (VoucherType = EnumClass.VoucherTypesEnum.CollectionOverDue) And (VoucherTakenFrom = EnumClass.ModuleTypesEnum.Loan) And (Not TrnType = 26) Then
                         bLoanIntDtls = New bTrnLoanDetails
@@ -382,7 +382,7 @@ Partial Public Class bDailyTransactions
                             .DailyAuto = TrnAuto
                             .DuePenal = Amount
                             .TrnDate = TrnDate
-                            UpdateLoanIntDetails = .InsertUpdateRecord(EnumClass.DataUpdateEnum.InsertData)
+                            UpdateLoanIntDetails = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                         End With
                     End If
                 End If
@@ -395,7 +395,7 @@ Partial Public Class bDailyTransactions
                         .DailyAuto = TrnAuto
                         .DueInterest = Amount
                         .TrnDate = TrnDate
-                        UpdateLoanIntDetails = .InsertUpdateRecord(EnumClass.DataUpdateEnum.InsertData)
+                        UpdateLoanIntDetails = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                     End With
                 ElseIf (VoucherType = EnumClass.VoucherTypesEnum.CollectionOverDue) And (VoucherTakenFrom = EnumClass.ModuleTypesEnum.Loan) And (Not TrnType = 26) Then
                     bLoanIntDtls = New bTrnLoanDetails
@@ -405,7 +405,7 @@ Partial Public Class bDailyTransactions
                         .DailyAuto = TrnAuto
                         .DuePenal = Amount
                         .TrnDate = TrnDate
-                        UpdateLoanIntDetails = .InsertUpdateRecord(EnumClass.DataUpdateEnum.InsertData)
+                        UpdateLoanIntDetails = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                     End With
                 End If
             End If

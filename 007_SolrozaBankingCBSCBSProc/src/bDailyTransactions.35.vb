@@ -29,7 +29,7 @@ Partial Public Class bDailyTransactions
             ' When a transaction is modified, its earlier log rows for this branch, reference and
             ' date are deleted first, so re-saving does not duplicate them. This runs before the
             ' empty check, so clearing the info on modification leaves no rows.
-            If pUpdateMode = EnumClass.DataUpdateEnum.Updation Then
+            If pUpdateMode = EnumClass.DataUpdateEnum.Update Then
                 If TrnProcessType = TransProcessEnum.Modification Then
                     objsTaxLogData = New dSTaxApplyLog
                     objsTaxLogData.DeleteRecordsByRefNo_Date(mvarBranchCode, mvarAuto, mvarTrnDate)
@@ -63,7 +63,7 @@ Partial Public Class bDailyTransactions
                     .TerminalID = mvarEntryNode
                     .OprRunDate = mvarEntryTime
                     .OprUserId = mvarOperator
-                    .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insertion)
+                    .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                 End With
             Next
             objsTaxLogData = Nothing
@@ -376,7 +376,7 @@ Partial Public Class bDailyTransactions
             mvarChequeNumber = 0
 
             blnCheckForCrossCCy = False
-            blnIsUpdateSuccess = InsertUpdateRecord(DataUpdateEnum.Insertion)
+            blnIsUpdateSuccess = InsertUpdateRecord(DataUpdateEnum.Insert)
 
             If blnIsUpdateSuccess Then
                 lngAuto = mvarAuto
@@ -401,7 +401,7 @@ Partial Public Class bDailyTransactions
 
                     mvarAmount = Math.Abs(pcrTrnAmt - mvarAmount)
                     mvarParticulars = "Exchange Diff. Amount Against Cross Currency Trans# " & pRecordNo & ", Orig Amt: " & VB6.Format(pcrTrnAmt, "0.0000")
-                    blnIsUpdateSuccess = InsertUpdateRecord(DataUpdateEnum.Insertion)
+                    blnIsUpdateSuccess = InsertUpdateRecord(DataUpdateEnum.Insert)
                 End If
                 mvarAcNo = lngTransCurrNostroAcno
                 ' Inter-branch legs are always transfers on the customer's side, and they share
@@ -443,7 +443,7 @@ Partial Public Class bDailyTransactions
                 TrnProcessType = TransProcessEnum.Slave
                 mvarChequeNumber = 0
 
-                blnIsUpdateSuccess = InsertUpdateRecord(DataUpdateEnum.Insertion)
+                blnIsUpdateSuccess = InsertUpdateRecord(DataUpdateEnum.Insert)
 
                 If blnIsUpdateSuccess Then
                     lngAuto = mvarAuto
@@ -544,7 +544,7 @@ Partial Public Class bDailyTransactions
             mvarChequeNumber = 0
             'not required cashier auto no here
             TrnProcessType = TransProcessEnum.Slave
-            Return InsertUpdateRecord(DataUpdateEnum.Insertion)
+            Return InsertUpdateRecord(DataUpdateEnum.Insert)
         Catch Excp As Exception
             Throw VSTLError(Excp, "GenerateTellerAcEntry", g_modName)
         End Try

@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 
 Imports Solroza.Banking.CBS.CBSData
-Imports Solroza.Banking.CBS.CBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports Solroza.Banking.CBS.DBConnect
 
 Partial Public Class bDailyTransactions

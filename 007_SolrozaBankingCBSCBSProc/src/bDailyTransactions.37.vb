@@ -200,7 +200,7 @@ Partial Public Class bDailyTransactions
                         mvarSystemGenerated = 1
                         ' The account leg is posted only if the contra insert succeeds, and the
                         ' account leg's own result is not checked.
-                        If InsertUpdateRecord(DataUpdateEnum.Authorise) Then
+                        If InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord) Then
                             '''''HO Branch Account
                             mvarBranchCode = pAcHostBr
                             mvarAcNo = pAcno
@@ -245,7 +245,7 @@ Partial Public Class bDailyTransactions
                             End If
 
                             mvarSystemGenerated = 1
-                            Call InsertUpdateRecord(DataUpdateEnum.Authorise)
+                            Call InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord)
                         End If
 
                     End If
@@ -368,7 +368,7 @@ Partial Public Class bDailyTransactions
                         mvarChequeNumber = 0
                         mvarSystemGenerated = 1
                         ' The account leg is posted only if the contra insert succeeds.
-                        If InsertUpdateRecord(DataUpdateEnum.Authorise) Then
+                        If InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord) Then
                             '''''HO Branch Account
                             mvarBranchCode = pAcHostBr
                             mvarAcNo = pAcno
@@ -497,7 +497,7 @@ Partial Public Class bDailyTransactions
                                 mvarParticulars = (pParticulars & " Trn Taken From " & mvarTransactionCode).Trim
                             End If
                             ''''''''''''''''''''''end of con proc''''''''''''''''''''''''''''
-                            If InsertUpdateRecord(DataUpdateEnum.Authorise) Then
+                            If InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord) Then
                                 '''''insert commission
                                 If mvarPtrCommission > 0 Then
                                     ' The commission P&L account is looked up in the transaction
@@ -541,7 +541,7 @@ Partial Public Class bDailyTransactions
                                     mvarSystemGenerated = 1
                                     ' The branch contra is posted only if the HO account leg
                                     ' succeeds.
-                                    If InsertUpdateRecord(DataUpdateEnum.Authorise) Then
+                                    If InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord) Then
 
                                         ''Inserting branch contra entry in transaction branch
                                         mvarAcNo = lngAcBranchHOAcNo
@@ -564,7 +564,7 @@ Partial Public Class bDailyTransactions
                                         mvarVoucherTakenFrom = CType(pOrgVchTakenFrom, ModuleTypesEnum)
                                         TrnProcessType = TransProcessEnum.AcceptNewTransaction
                                         mvarSystemGenerated = 1
-                                        Call InsertUpdateRecord(DataUpdateEnum.Authorise)
+                                        Call InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord)
                                     End If
                                 End If
 

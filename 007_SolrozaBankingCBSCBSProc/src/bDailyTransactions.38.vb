@@ -266,7 +266,7 @@ Partial Public Class bDailyTransactions
             ' copied to it and saved whatever the update above returned.
             If VoucherType = Enums.EnumClass.VoucherTypesEnum.ePayOrder Then
                 PayOrderDetails.Supervisor = pSpr
-                PayOrderDetails.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.eUpdate)
+                PayOrderDetails.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update)
             End If
             ds = Nothing
         Catch ex As Exception
@@ -283,7 +283,7 @@ Partial Public Class bDailyTransactions
             ' The same pay order rule applies as in UpdateSprDetailsForValidTrn.
             If VoucherType = Enums.EnumClass.VoucherTypesEnum.ePayOrder Then
                 PayOrderDetails.Supervisor = pSpr
-                PayOrderDetails.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.eUpdate)
+                PayOrderDetails.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update)
             End If
             ds = Nothing
         Catch ex As Exception
@@ -354,7 +354,7 @@ Partial Public Class bDailyTransactions
                 bParCLog.Particulars = rs.Rows(0)("Particulars").ToString
                 bParCLog.AcNo = CLng(rs.Rows(0)("AcNo"))
                 bParCLog.NewParticulars = pNewParticulars
-                bParCLog.InsertUpdateRecord(DataUpdateEnum.eInsert)
+                bParCLog.InsertUpdateRecord(DataUpdateEnum.Insert)
                 lngID = bParCLog.AutoNo
                 bParCLog = Nothing
             End If
@@ -436,14 +436,14 @@ Partial Public Class bDailyTransactions
                 ' The debit leg reuses every field set for the credit leg and changes only the
                 ' account, type, voucher type, side and narration. Both legs therefore carry the
                 ' same amount, currency, rate, scroll and batch numbers.
-                If InsertUpdateRecord(DataUpdateEnum.eInsert) Then
+                If InsertUpdateRecord(DataUpdateEnum.Insert) Then
                     mvarAcNo = pPayableAcno
                     mvarTrnType = 3
                     mvarVoucherType = Enums.EnumClass.VoucherTypesEnum.eTDInterestPayable
                     mvarCrDr = Enums.EnumClass.TransactionNatureEnum.eFlg_Dr   ' Debit
                     ' The debit narration ends with the credited account number.
                     mvarParticulars = mvarParticulars & " " & pAcno
-                    If InsertUpdateRecord(DataUpdateEnum.eInsert) Then
+                    If InsertUpdateRecord(DataUpdateEnum.Insert) Then
 
                         objBCTTTrans = New bBCTTTransactions()
                         With objBCTTTrans
@@ -460,7 +460,7 @@ Partial Public Class bDailyTransactions
                             .TaxAmount = mvarAmount
                             .TaxPercent = TaxRate
                             .TrnDate = mvarTrnDate
-                            GenerateBCTTVouchers = .InsertUpdateRecord(DataUpdateEnum.eInsert)
+                            GenerateBCTTVouchers = .InsertUpdateRecord(DataUpdateEnum.Insert)
                         End With
                         objBCTTTrans = Nothing
 

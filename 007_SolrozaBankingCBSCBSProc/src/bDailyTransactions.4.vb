@@ -198,17 +198,17 @@ Partial Public Class bDailyTransactions
                         If Amount <> CurrencyAmount Then
                             GetTrnCrossCurrencyDetails(TrnAuto, BranchCode, TrnDate, mvarCurrencyBuyingRate, mvarCurrencySellingRate)
                         End If
-                        If mvarVoucherType = Enums.VoucherTypesEnum.GovtPNCollnCash Or mvarVoucherType = Enums.VoucherTypesEnum.GovtPNCollnTransfer Then
+                        If mvarVoucherType = Enums.EnumClass.VoucherTypesEnum.GovtPNCollnCash Or mvarVoucherType = Enums.EnumClass.VoucherTypesEnum.GovtPNCollnTransfer Then
                             GetGovtDetails(dt)
                         End If
-                        If mvarVoucherType = Enums.VoucherTypesEnum.EBTTrn Then
+                        If mvarVoucherType = Enums.EnumClass.VoucherTypesEnum.EBTTrn Then
                             GetUtilityDetails(dt)
                         End If
-                        If mvarVoucherType = Enums.VoucherTypesEnum.ThirdPartyProdTrn Then
+                        If mvarVoucherType = Enums.EnumClass.VoucherTypesEnum.ThirdPartyProdTrn Then
                             GetThirdPartyProdTrn(dt)
                         End If
 
-                        If mvarVoucherTakenFrom = CBS.Enums.ModuleTypesEnum.OtherPayment Then
+                        If mvarVoucherTakenFrom = CBS.Enums.EnumClass.ModuleTypesEnum.OtherPayment Then
                             OtherPayment.GetRecord(AutoID, TrnDate, BranchCode)
                         End If
 
@@ -231,22 +231,22 @@ Partial Public Class bDailyTransactions
                        
                         ' The And operators here do not short-circuit, so every Accounts property
                         ' in this condition is read each time.
-                        If (_BankNature = Enums.BankNatureEnum.Treasury AndAlso Accounts.IsMOF = 1) And (Accounts.BaseType = Enums.BaseTypesEnum.RemittancePayable Or _
-                            Accounts.BaseType = Enums.BaseTypesEnum.MiscellaneousRemittanceAdj) And VoucherType = VoucherTypesEnum.CashTransaction Then
+                        If (_BankNature = Enums.EnumClass.BankNatureEnum.Treasury AndAlso Accounts.IsMOF = 1) And (Accounts.BaseType = Enums.EnumClass.BaseTypeEnum.RemittancePayable Or _
+                            Accounts.BaseType = Enums.EnumClass.BaseTypeEnum.MiscellaneousRemittanceAdj) And VoucherType = VoucherTypesEnum.CashTransaction Then
                             MySplTrnObj = New bTrnSpl
                             MySplTrnObj.GetRecord(mvarAuto, mvarTrnDate, mvarBranchCode)
                         End If
 
                         ' Appending "" guards against a missing BankShortName setting before
                         ' ToUpper is called.
-                        If (_BankNature = Enums.BankNatureEnum.NDCC OrElse (System.Configuration.ConfigurationManager.AppSettings("BankShortName") & "").ToUpper() = "YLNS") AndAlso Accounts.BaseType = BaseTypesEnum.NostroBase And VoucherType = VoucherTypesEnum.NostroCharges Then
+                        If (_BankNature = Enums.EnumClass.BankNatureEnum.NDCC OrElse (System.Configuration.ConfigurationManager.AppSettings("BankShortName") & "").ToUpper() = "YLNS") AndAlso Accounts.BaseType = BaseTypeEnum.NostroBase And VoucherType = VoucherTypesEnum.NostroCharges Then
                             MySplTrnObj = New bTrnSpl
                             MySplTrnObj.GetRecord(mvarAuto, mvarTrnDate, mvarBranchCode)
                         End If
 
                         ' AndAlso ensures DepositMaster is read only after the bank nature and
                         ' base type checks pass.
-                        If _BankNature = Enums.BankNatureEnum.DevelopmentBank AndAlso Accounts.BaseType = Enums.BaseTypesEnum.MiscellaneousDepositTD AndAlso _
+                        If _BankNature = Enums.EnumClass.BankNatureEnum.DevelopmentBank AndAlso Accounts.BaseType = Enums.EnumClass.BaseTypeEnum.MiscellaneousDepositTD AndAlso _
                         Accounts.DepositMaster.IsPreMature = False AndAlso Accounts.DepositMaster.SchemeNature = "F" Then
                             ' This branch reuses an object created by an earlier branch, while the
                             ' two branches above always create a new one.
@@ -263,7 +263,7 @@ Partial Public Class bDailyTransactions
                 If mvarDenominationFlag = 1 Then
                     mvarValidForCashierCorrTrn = False
                 End If
-                If mvarStatus <> Enums.StatusTypeEnum.Normal Then
+                If mvarStatus <> Enums.EnumClass.StatusTypeEnum.Normal Then
                     mvarValidForCashierCorrTrn = False
                 End If
                 If moreThanOneRec Then
@@ -319,20 +319,20 @@ Partial Public Class bDailyTransactions
             rs = New Solroza.Banking.CBS.CBSData.dRunningNumbers
             Select Case Val(mvarCrDr)
                 Case 1
-                    If mvarScrollID = 0 Then mvarScrollID = rs.NextNumber(Enums.RunningNumbersEnum.CashOut)
+                    If mvarScrollID = 0 Then mvarScrollID = rs.NextNumber(Enums.EnumClass.RunningNumbersEnum.CashOut)
                 Case 2
-                    If mvarScrollID = 0 Then mvarScrollID = rs.NextNumber(Enums.RunningNumbersEnum.CashIn)
+                    If mvarScrollID = 0 Then mvarScrollID = rs.NextNumber(Enums.EnumClass.RunningNumbersEnum.CashIn)
                 Case 4
-                    If mvarScrollID = 0 Then mvarScrollID = rs.NextNumber(Enums.RunningNumbersEnum.SwitchOut)
+                    If mvarScrollID = 0 Then mvarScrollID = rs.NextNumber(Enums.EnumClass.RunningNumbersEnum.SwitchOut)
                 Case 5
-                    If mvarScrollID = 0 Then mvarScrollID = rs.NextNumber(Enums.RunningNumbersEnum.SwitchIn)
+                    If mvarScrollID = 0 Then mvarScrollID = rs.NextNumber(Enums.EnumClass.RunningNumbersEnum.SwitchIn)
                 Case 3, 6
-                    If mvarScrollID = 0 Then mvarScrollID = rs.NextNumber(Enums.RunningNumbersEnum.Transfer)
+                    If mvarScrollID = 0 Then mvarScrollID = rs.NextNumber(Enums.EnumClass.RunningNumbersEnum.Transfer)
             End Select
             ' A TD batch number is assigned when none exists, except for Pigmy-module entries
             ' whose voucher type is not PigmyTrans.
-            If ((mvarVoucherTakenFrom <> Enums.ModuleTypesEnum.Pigmy) Or (mvarVoucherTakenFrom = Enums.ModuleTypesEnum.Pigmy And mvarVoucherType = Enums.VoucherTypesEnum.PigmyTrans)) AndAlso mvarTDBatchNumber = 0 Then
-                mvarTDBatchNumber = rs.NextNumber(Enums.RunningNumbersEnum.TDBkNo)
+            If ((mvarVoucherTakenFrom <> Enums.EnumClass.ModuleTypesEnum.Pigmy) Or (mvarVoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.Pigmy And mvarVoucherType = Enums.EnumClass.VoucherTypesEnum.PigmyTrans)) AndAlso mvarTDBatchNumber = 0 Then
+                mvarTDBatchNumber = rs.NextNumber(Enums.EnumClass.RunningNumbersEnum.TDBkNo)
             End If
             ' When no transaction code is set, it defaults to the branch code.
             If mvarTransactionCode = 0 Then mvarTransactionCode = mvarBranchCode

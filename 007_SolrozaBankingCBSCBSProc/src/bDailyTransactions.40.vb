@@ -55,7 +55,7 @@ Partial Public Class bDailyTransactions
                 .ReversalInd = 1
                 .TDSOperationsType = EnumClass.TDSOperationsEnum.AccrueInterestAmount
                 .IsEntryFromIntApply = True
-                If .InsertUpdateRecord(EnumClass.DataUpdateEnum.NewRecord) Then
+                If .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert) Then
                     AddRecToTDSMaster = True
                 Else
                     AddRecToTDSMaster = False

@@ -333,7 +333,7 @@ Partial Public Class bDailyTransactions
 
                             mvarAcNo = mAcNoAlt
                             mvarVoucherType = EnumClass.VoucherTypesEnum.AccountPremature
-                            mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                            mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                             mvarDepositNumber = mDepositNumber
                             ' The cash token is cleared so later transfer legs do not carry it.
                             mvarTokenID = ""
@@ -355,7 +355,7 @@ Partial Public Class bDailyTransactions
                                     Else
                                         mvarVoucherType = EnumClass.VoucherTypesEnum.JournalVoucher
                                     End If
-                                    mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                                    mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                     mvarVoucherType = EnumClass.VoucherTypesEnum.JournalVoucher
                                 ElseIf RemainAmtPayMode = EnumClass.RemainAmtPayModeEnum.CURRENTACCOUNT Then
                                     mOrgAcNo = AcNo
@@ -382,7 +382,7 @@ Partial Public Class bDailyTransactions
                                         .RemmiterName = GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0280")
                                     End With
                                     If mvarAmount <> 0 Then
-                                        mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                                        mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                     End If
                                     mvarVoucherType = EnumClass.VoucherTypesEnum.JournalVoucher
                                     ' AcNo is set back to the value read just before the
@@ -451,7 +451,7 @@ Partial Public Class bDailyTransactions
                             mvarAcNo = mCrInterestAcno
                         End If
                         mvarParticulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0283"), CStr(mAcNo), CStr(mDepositNumber))
-                        mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                        mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
 
                         ''Transfer Excess Interest Residual After deducting Renewal Int.(Loan) to OverDue A/c
                         If mOK Then
@@ -467,7 +467,7 @@ Partial Public Class bDailyTransactions
                                     mvarDepositNumber = mDepositNumber
                                     mvarVoucherType = EnumClass.VoucherTypesEnum.JournalVoucher
                                     mvarParticulars = GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0284")
-                                    mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                                    mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                 End If
                             End If
                         End If
@@ -510,7 +510,7 @@ Partial Public Class bDailyTransactions
                                 mvarAcNo = mCrInterestAcno
                             End If
                             mvarParticulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0285"), CStr(mAcNo), CStr(mDepositNumber))
-                            mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                            mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                             mvarTokenID = ""
 
                             If mOK Then
@@ -527,7 +527,7 @@ Partial Public Class bDailyTransactions
                                         mvarVoucherType = EnumClass.VoucherTypesEnum.JournalVoucher
                                     End If
                                     mvarParticulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0669"), CStr(mAcNo), CStr(mDepositNumber))
-                                    mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                                    mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                     mvarVoucherType = EnumClass.VoucherTypesEnum.JournalVoucher
                                 ElseIf RemainAmtPayMode = EnumClass.RemainAmtPayModeEnum.CURRENTACCOUNT Then
                                     mOrgAcNo = AcNo
@@ -551,7 +551,7 @@ Partial Public Class bDailyTransactions
                                         .RemmiterName = GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0280")
                                     End With
                                     If mvarAmount <> 0 Then
-                                        mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                                        mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                     End If
                                     mvarVoucherType = EnumClass.VoucherTypesEnum.JournalVoucher
                                     AcNo = mOrgAcNo
@@ -572,7 +572,7 @@ Partial Public Class bDailyTransactions
                                 mvarDepositNumber = mDepositNumber
                                 mvarVoucherType = EnumClass.VoucherTypesEnum.JournalVoucher
                                 mvarParticulars = GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0287")
-                                mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                                mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                             End If
                         End If
 
@@ -608,7 +608,7 @@ Partial Public Class bDailyTransactions
                                 mvarAcNo = mCrInterestAcno
                             End If
                             mvarParticulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0285"), CStr(mAcNo), CStr(mDepositNumber))
-                            mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                            mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                             mvarTokenID = ""
 
                             If mOK Then
@@ -623,7 +623,7 @@ Partial Public Class bDailyTransactions
                                     End If
                                     mvarDepositNumber = 0
                                     mvarParticulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0669"), CStr(mAcNo), CStr(mDepositNumber))
-                                    mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                                    mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                     mvarVoucherType = EnumClass.VoucherTypesEnum.JournalVoucher
                                 ElseIf RemainAmtPayMode = EnumClass.RemainAmtPayModeEnum.CURRENTACCOUNT Then
                                     mOrgAcNo = AcNo
@@ -646,7 +646,7 @@ Partial Public Class bDailyTransactions
                                         .RemmiterName = GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0280")
                                     End With
                                     If mvarAmount <> 0 Then
-                                        mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                                        mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                     End If
                                     mvarVoucherType = EnumClass.VoucherTypesEnum.JournalVoucher
                                     AcNo = mOrgAcNo
@@ -687,7 +687,7 @@ Partial Public Class bDailyTransactions
                                     mvarDepositNumber = mDepositNumber
                                     mvarVoucherType = EnumClass.VoucherTypesEnum.JournalVoucher
                                     mvarParticulars = GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0287")
-                                    mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                                    mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                 End If
                             End If
                         Else
@@ -705,7 +705,7 @@ Partial Public Class bDailyTransactions
                                     mvarDepositNumber = mDepositNumber
                                     mvarVoucherType = EnumClass.VoucherTypesEnum.JournalVoucher
                                     mvarParticulars = GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0287")
-                                    mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                                    mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                 End If
                             End If
                         End If
@@ -754,7 +754,7 @@ Partial Public Class bDailyTransactions
                     ' installment posting.
                     .PenalAmount = .PenalAmount + .LateInstallmentCharges
 
-                    SaveDepositTransactionForOverdue = .InsertUpdateRecord(EnumClass.DataUpdateEnum.eduUpdate)
+                    SaveDepositTransactionForOverdue = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                     ' Installment and FD-RD types save only the deposit record and jump straight
                     ' to the restore step. None of the tax, interest, excess-interest, payable,
                     ' provision or PL legs below are posted for them, and the result of the master
@@ -790,11 +790,11 @@ Partial Public Class bDailyTransactions
                         mvarVoucherType = EnumClass.VoucherTypesEnum.AccountTax
                         mvarAcNo = mCrInterestAcno
                         mvarTrnType = EnumClass.TransactionTypesEnum.ttTransfer
-                        mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                        mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                         mvarAcNo = mAcNo
                         mvarDepositNumber = mDepositNumber
                         mvarTrnType = EnumClass.TransactionTypesEnum.ttNarration
-                        mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                        mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                         mvarVoucherType = mAccountType
                         ' mCashParticulars is empty unless a premature narration was saved above,
                         ' so particulars after the tax leg may be blank.
@@ -812,7 +812,7 @@ Partial Public Class bDailyTransactions
                         mvarAmount = mvarInterestCreditToAccount
                         mvarAuto = 0
                         mvarVoucherType = EnumClass.VoucherTypesEnum.JournalVoucher
-                        mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                        mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                         mvarVoucherType = mAccountType    'Reset original value
                     End If
 
@@ -858,7 +858,7 @@ Partial Public Class bDailyTransactions
                             If mvarAmount > 0 Then
                                 mvarAuto = 0
                                 mvarVoucherType = EnumClass.VoucherTypesEnum.JournalVoucher
-                                mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                                mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                 mvarVoucherType = mAccountType    'Reset original value
                                 ' This jump skips the interest-to-PL leg, because here the whole
                                 ' account debit has already been posted without netting the PL
@@ -870,7 +870,7 @@ Partial Public Class bDailyTransactions
                         If mvarAmount > 0 Then
                             mvarAuto = 0
                             mvarVoucherType = EnumClass.VoucherTypesEnum.JournalVoucher
-                            mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                            mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                             mvarVoucherType = mAccountType    'Reset original value
                         End If
 
@@ -889,7 +889,7 @@ Partial Public Class bDailyTransactions
                             If mvarAmount > 0 Then
                                 mvarAuto = 0
                                 mvarVoucherType = EnumClass.VoucherTypesEnum.JournalVoucher
-                                mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                                mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                 mvarVoucherType = mAccountType    'Reset original value
                             End If
                             mvarParticulars = ""
@@ -913,7 +913,7 @@ Partial Public Class bDailyTransactions
                             If mvarAmount > 0 Then
                                 mvarAuto = 0
                                 mvarVoucherType = EnumClass.VoucherTypesEnum.JournalVoucher
-                                mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                                mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                 mvarVoucherType = mAccountType    'Reset original value
 
                             End If
@@ -930,7 +930,7 @@ SkipInterestToPL:
                         If mvarAmount > 0 Then
                             mvarAuto = 0
                             mvarVoucherType = EnumClass.VoucherTypesEnum.JournalVoucher
-                            mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                            mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                             mvarVoucherType = mAccountType    'Reset original value
                         End If
                     End If
@@ -1033,7 +1033,7 @@ SkipInterestToPL:
                                     mvarDepositNumber = 0
                                 End If
 
-                                mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                                mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                 If mRegisterNumber <> 0 Then mvarDepositNumber = mRegisterNumber
                                 mRegisterNumber = 0
                                 If mAccountType = EnumClass.VoucherTypesEnum.AccountClosing Then
@@ -1050,7 +1050,7 @@ SkipInterestToPL:
                                             mRegisterNumber = mvarDepositNumber
                                             mvarDepositNumber = 0
                                         End If
-                                        mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                                        mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                         If mRegisterNumber <> 0 Then mvarDepositNumber = mRegisterNumber
                                         mRegisterNumber = 0
                                     End If
@@ -1097,7 +1097,7 @@ SkipInterestToPL:
                                     End If
 
                                     If mvarAmount <> 0 Then
-                                        mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                                        mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                     End If
                                     If mRegisterNumber <> 0 Then mvarDepositNumber = mRegisterNumber
                                     mRegisterNumber = 0
@@ -1124,7 +1124,7 @@ SkipInterestToPL:
                                     mvarTrnType = EnumClass.TransactionTypesEnum.ttCash
                                     mvarTokenID = mRenewToken
                                     If mvarAmount <> 0 Then
-                                        mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                                        mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                     End If
                                     mvarTokenID = ""
                                 Else
@@ -1153,7 +1153,7 @@ SkipInterestToPL:
                                             End If
                                             mvarParticulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0292"), CStr(mAcNo))
                                             If mvarAmount <> 0 Then
-                                                mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                                                mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                                 mvarVoucherType = EnumClass.VoucherTypesEnum.JournalVoucher
                                             End If
                                         ElseIf RemainAmtPayMode = EnumClass.RemainAmtPayModeEnum.CURRENTACCOUNT Then
@@ -1179,7 +1179,7 @@ SkipInterestToPL:
                                                     .Favouring = mName
                                                     .RemmiterName = GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0280")
                                                 End With
-                                                mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                                                mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                             End If
                                             mvarVoucherType = EnumClass.VoucherTypesEnum.JournalVoucher
                                             AcNo = mOrgAcNo
@@ -1212,7 +1212,7 @@ SkipInterestToPL:
                                 Else
                                     mvarTrnType = EnumClass.TransactionTypesEnum.ttNarration
                                 End If
-                                mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                                mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                             Else
                                 mvarParticulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0294"), CStr(mAcNo), CStr(mDepositNumber))
                                 mvarAmount = ExcessInterest
@@ -1227,12 +1227,12 @@ SkipInterestToPL:
                                     mvarAcNo = mCrInterestAcno
                                     mvarTrnType = EnumClass.TransactionTypesEnum.ttTransfer
                                 End If
-                                mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                                mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
 
                                 mvarAcNo = mAcNo
                                 mvarTrnType = EnumClass.TransactionTypesEnum.ttNarration
                                 mvarDepositNumber = mDepositNumber
-                                mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                                mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                             End If
 
                             ' Outside cash mode, the amount paid out is debited from the deposit
@@ -1255,7 +1255,7 @@ SkipInterestToPL:
                                     mvarCrDr = EnumClass.TransactionNatureEnum.DBTransfer
                                     mvarTrnType = EnumClass.TransactionTypesEnum.ttNarration
                                     If mvarAmount <> 0 Then
-                                        mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                                        mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                     End If
                                 End If
                             ElseIf mOK Then
@@ -1278,7 +1278,7 @@ SkipInterestToPL:
                                     mvarTrnType = EnumClass.TransactionTypesEnum.ttNarration
                                     mvarCrDr = EnumClass.TransactionNatureEnum.DBTransfer
                                     If mvarAmount <> 0 Then
-                                        mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                                        mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                     End If
 
                                 ElseIf Not mInterestPayableAcno = 0 And Not mInterestPayableAcno = mOdInterestAcNo Then
@@ -1288,21 +1288,21 @@ SkipInterestToPL:
                                     mvarTrnType = EnumClass.TransactionTypesEnum.ttNarration
                                     mvarCrDr = EnumClass.TransactionNatureEnum.DBTransfer
                                     If mvarAmount <> 0 Then
-                                        mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                                        mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                     End If
                                 Else
                                     mvarAcNo = mCrInterestAcno
                                     mvarCrDr = EnumClass.TransactionNatureEnum.CashWithdrawal
                                     mvarTrnType = EnumClass.TransactionTypesEnum.ttCash
                                     If mvarAmount <> 0 Then
-                                        mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                                        mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                     End If
                                     mvarAcNo = mAcNo
                                     mvarTrnType = EnumClass.TransactionTypesEnum.ttNarration
                                     mvarDepositNumber = mDepositNumber
                                     mvarCrDr = EnumClass.TransactionNatureEnum.DBTransfer
                                     If mvarAmount <> 0 Then
-                                        mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                                        mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                     End If
                                 End If
                             End If
@@ -1354,7 +1354,7 @@ SkipInterestToPL:
                         End If
                     End If
 
-                    mOK = .InsertUpdateRecord(EnumClass.DataUpdateEnum.eduUpdate)
+                    mOK = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
 
                 End If
             End With
@@ -1380,13 +1380,13 @@ SkipInterestToPL:
                         If CBool(mvarInterestCreditToPayable) Then
                             mvarAmount = mvarInterestCreditToPayable
                             mvarAuto = 0
-                            mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                            mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                         End If
 
                         If mvarExcessInterestCreditToPayable <> 0 Then
                             mvarAmount = mvarExcessInterestCreditToPayable
                             mvarAuto = 0
-                            mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                            mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                         End If
                     End If
                 End If
@@ -1424,7 +1424,7 @@ SkipInterestToPL:
                                 End If
                                 If mvarAmount > 0 Then
                                     mvarAuto = 0
-                                    mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                                    mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                     GoTo 10
                                 End If
                             End If
@@ -1435,7 +1435,7 @@ SkipInterestToPL:
                                 mvarAmount = mInterestAccrued
                                 If mvarAmount > 0 Then
                                     mvarAuto = 0
-                                    mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                                    mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                 End If
                                 mvarAmount = mvarInterestDebitToPayable - mInterestAccrued
                                 mvarTokenID = ""
@@ -1443,7 +1443,7 @@ SkipInterestToPL:
                                 mvarAmount = mvarInterestDebitToPayable
                                 If mvarAmount > 0 Then
                                     mvarAuto = 0
-                                    mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                                    mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                 End If
                             End If
                         Else
@@ -1461,7 +1461,7 @@ SkipInterestToPL:
 
                         If mvarAmount > 0 Then
                             mvarAuto = 0
-                            mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                            mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                         End If
 
                         mvarTokenID = ""
@@ -1472,7 +1472,7 @@ SkipInterestToPL:
                             mvarAmount = mvarInterestCreditToPL
                             If mvarAmount > 0 Then
                                 mvarAuto = 0
-                                mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                                mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                             End If
                         End If
 10:
@@ -1488,7 +1488,7 @@ SkipInterestToPL:
                             mvarAmount = mvarExcessInterestDebitToPayable
                             If mvarAmount > 0 Then
                                 mvarAuto = 0
-                                mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                                mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                             End If
 
                             mvarTokenID = ""
@@ -1516,12 +1516,12 @@ SkipInterestToPL:
                             mvarAmount = mvarInterestProvisionCreditToPayable
                             mvarAuto = 0
                             mvarVoucherType = EnumClass.VoucherTypesEnum.JournalVoucher
-                            mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                            mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
 
                             mvarAcNo = mAcNo : mvarDepositNumber = mDepositNumber
                             mvarAcType = CShort(Me(mAcNo))
                             mvarTrnType = EnumClass.TransactionTypesEnum.ttNarration
-                            mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                            mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                         End If
                     End If
 
@@ -1538,14 +1538,14 @@ SkipInterestToPL:
                             mvarAmount = mvarInterestProvisionCreditToPayable
                             mvarAuto = 0
                             mvarVoucherType = EnumClass.VoucherTypesEnum.JournalVoucher
-                            mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                            mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                         End If
                         If Not mvarInterestProvisionDebitToPayable = 0 Then
                             mvarCrDr = EnumClass.TransactionNatureEnum.DBTransfer
                             mvarAmount = mvarInterestProvisionDebitToPayable
                             mvarAuto = 0
                             mvarVoucherType = EnumClass.VoucherTypesEnum.JournalVoucher
-                            mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                            mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                         End If
                     End If
                 End If
@@ -1565,7 +1565,7 @@ SkipInterestToPL:
                     mvarAuto = 0
                     mvarVoucherType = EnumClass.VoucherTypesEnum.JournalVoucher
 
-                    mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                    mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                 End If
             End If
 
@@ -1582,25 +1582,25 @@ SkipInterestToPL:
                         mvarCrDr = EnumClass.TransactionNatureEnum.CreditTransfer
                         mvarAmount = mvarInterestCreditToPL
                         mvarAuto = 0
-                        mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                        mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                     End If
                     If Not mvarInterestDebitToPL = 0 Then
                         mvarCrDr = EnumClass.TransactionNatureEnum.DBTransfer
                         mvarAmount = mvarInterestDebitToPL
                         mvarAuto = 0
-                        mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                        mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                     End If
                     If Not mvarInterestProvisionCreditToPL = 0 Then
                         mvarCrDr = EnumClass.TransactionNatureEnum.CreditTransfer
                         mvarAmount = mvarInterestProvisionCreditToPL
                         mvarAuto = 0
-                        mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                        mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                     End If
                     If Not mvarInterestProvisionDebitToPL = 0 Then
                         mvarCrDr = EnumClass.TransactionNatureEnum.DBTransfer
                         mvarAmount = mvarInterestProvisionDebitToPL
                         mvarAuto = 0
-                        mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.eduInsert)
+                        mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                     End If
                 End If
             End If

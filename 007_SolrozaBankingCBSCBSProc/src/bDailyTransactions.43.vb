@@ -158,7 +158,7 @@ Partial Public Class bDailyTransactions
                     .TrnProcessType = EnumClass.TransProcessEnum.CPCSPayment
                     ' The credit leg is posted only when the debit insert succeeds. The bill's
                     ' payment references are taken from the debit leg.
-                    If .InsertUpdateRecord(EnumClass.DataUpdateEnum.NewRecord) Then
+                    If .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert) Then
                         cpcsObj.PaymentDailyAuto = .TrnAuto
                         cpcsObj.PaymentBranchCode = .BranchCode
 
@@ -174,7 +174,7 @@ Partial Public Class bDailyTransactions
                         .VoucherType = EnumClass.VoucherTypesEnum.CashPayment
                         .Particulars = "CPCS Margin Transfer From A/c No : " & mvarCurrentAcNo
                         .ServiceTaxVoucherInfo = ""
-                        mvarIsSuccessfull = .InsertUpdateRecord(EnumClass.DataUpdateEnum.NewRecord)
+                        mvarIsSuccessfull = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                     End If
 
                     '----- UPDATE CPCS DETAILS TABLE
@@ -186,7 +186,7 @@ Partial Public Class bDailyTransactions
 
                     ' Runs whether or not the postings succeeded. The posting result reaches the
                     ' caller only through the return value.
-                    cpcsObj.InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateRecord)
+                    cpcsObj.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
 
                 ElseIf VoucherType = EnumClass.VoucherTypesEnum.InternalReceipt Then
 
@@ -201,7 +201,7 @@ Partial Public Class bDailyTransactions
                     Dim mvarRateFlag As String
                     mvarRateFlag = ""
                     If Not cpcsObj.GetIntDaysRateAmount(cpcsObj.AutoNo, mvarTrnDate, mvarIntDays, mvarIntRate, interestCalAmount, mvarRateFlag) Then
-                        cpcsObj.InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateRecord)
+                        cpcsObj.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                         ' The error text comes from the rate flag returned by the lookup.
                         ErrorStr = mvarRateFlag
                         Return False
@@ -209,7 +209,7 @@ Partial Public Class bDailyTransactions
 
                     ' Zero interest saves the bill and succeeds without any voucher.
                     If interestCalAmount = 0 Then
-                        cpcsObj.InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateRecord)
+                        cpcsObj.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                         Return True
                     End If
 
@@ -218,7 +218,7 @@ Partial Public Class bDailyTransactions
                     ' The interest credit account comes from the CPCS account's type. A value of 0
                     ' means none is set, and no interest is posted.
                     If mvarAccounts.AccountType.InterestReceivedAccount = 0 Then
-                        cpcsObj.InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateRecord)
+                        cpcsObj.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                         ErrorStr = GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0633")
                         Return False
                     End If
@@ -249,7 +249,7 @@ Partial Public Class bDailyTransactions
                     .Particulars = "Dr. Int. for " & mvarIntDays.ToString & " Days @" & mvarIntRate.ToString("0.00") & "% for CPCS purchase amount " & cpcsObj.PurchaseAmount.ToString("0.00") & " for CPCS a/c no " & cpcsObj.CPCSAcNo
                     .ServiceTaxVoucherInfo = ""
                     .TrnProcessType = EnumClass.TransProcessEnum.CPCSPayment
-                    If .InsertUpdateRecord(EnumClass.DataUpdateEnum.NewRecord) Then
+                    If .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert) Then
                         cpcsObj.ReceiveDailyAuto = .TrnAuto
                         cpcsObj.ReceiveBranchCode = .BranchCode
 
@@ -262,12 +262,12 @@ Partial Public Class bDailyTransactions
                         .VoucherType = EnumClass.VoucherTypesEnum.CashPayment
                         .Particulars = "Cr. Int. for " & mvarIntDays.ToString & " Days @" & mvarIntRate.ToString("0.00") & "% for CPCS purchase amount " & cpcsObj.PurchaseAmount.ToString("0.00") & " from a/c no " & mvarCurrentAcNo
                         .ServiceTaxVoucherInfo = ""
-                        mvarIsSuccessfull = .InsertUpdateRecord(EnumClass.DataUpdateEnum.NewRecord)
+                        mvarIsSuccessfull = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                     End If
 
                     ' Saves the bill with receive references from the debit leg. This happens even
                     ' if the credit leg failed.
-                    cpcsObj.InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateRecord)
+                    cpcsObj.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
 
                 End If
 
@@ -376,7 +376,7 @@ Partial Public Class bDailyTransactions
                 ' Both legs take this object's batch and scroll, so they join the current batch.
                 .TDBatchNumber = TDBatchNumber
                 .ScrollID = ScrollID
-                If .InsertUpdateRecord(EnumClass.DataUpdateEnum.NewRecord) Then
+                If .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert) Then
 
                     '--INSERT EC PAYMENT CHARGES
                     .TrnAuto = 0
@@ -387,7 +387,7 @@ Partial Public Class bDailyTransactions
                     .ServiceTaxVoucherInfo = ""
                     .TDBatchNumber = TDBatchNumber
                     .ScrollID = ScrollID
-                    mvarIsSuccess = .InsertUpdateRecord(EnumClass.DataUpdateEnum.NewRecord)
+                    mvarIsSuccess = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                 End If
             End With
 

@@ -63,7 +63,7 @@ Partial Public Class bDailyTransactions
                 .TDBatchNumber = mvarTDBatchNumber
 
                 If Not .IsValid Then ErrorStr = clsDailyTrans.ErrorStr : GenerateDailyDepoPaymentChargesVouchers = False : Exit Function
-                .InsertUpdateRecord(DataUpdateEnum.InsertData)
+                .InsertUpdateRecord(DataUpdateEnum.Insert)
 
                 ' The same object is reused for the credit leg. Only account, side, deposit number
                 ' and particulars change, so both legs share the amount, dates, scroll ID and
@@ -78,7 +78,7 @@ Partial Public Class bDailyTransactions
                 ' The debit leg is already inserted when this check runs. A False from here comes
                 ' after one voucher has been written.
                 If Not .IsValid Then ErrorStr = clsDailyTrans.ErrorStr : GenerateDailyDepoPaymentChargesVouchers = False : Exit Function
-                .InsertUpdateRecord(DataUpdateEnum.InsertData)
+                .InsertUpdateRecord(DataUpdateEnum.Insert)
 
             End With
 
@@ -149,7 +149,7 @@ Partial Public Class bDailyTransactions
                     .TDBatchNumber = mvarTDBatchNumber
 
                     If Not .IsValid Then ErrorStr = clsDailyTrans.ErrorStr : GenerateDailyDepoPaymentPenaltyChargesVouchers = False : Exit Function
-                    .InsertUpdateRecord(DataUpdateEnum.InsertData)
+                    .InsertUpdateRecord(DataUpdateEnum.Insert)
 
                     .AcNo = clsDailyDepoControl.PremPtyRecPLAc
                     .CrDr = TransactionNatureEnum.Credit
@@ -157,7 +157,7 @@ Partial Public Class bDailyTransactions
                     .Particulars = "Daily Deposit Premature Penalty Charges " & CStr(Accounts.DepositMaster.Acno) & "/" & CStr(Accounts.DepositMaster.DepositNumber)
 
                     If Not .IsValid Then ErrorStr = clsDailyTrans.ErrorStr : GenerateDailyDepoPaymentPenaltyChargesVouchers = False : Exit Function
-                    .InsertUpdateRecord(DataUpdateEnum.InsertData)
+                    .InsertUpdateRecord(DataUpdateEnum.Insert)
 
                 End With
             Else
@@ -220,7 +220,7 @@ Partial Public Class bDailyTransactions
                     .TDBatchNumber = mvarTDBatchNumber
 
                     If Not .IsValid Then ErrorStr = clsDailyTrans.ErrorStr : GenerateDailyDepoPaymentStationaryChargesVouchers = False : Exit Function
-                    .InsertUpdateRecord(DataUpdateEnum.InsertData)
+                    .InsertUpdateRecord(DataUpdateEnum.Insert)
 
                     .AcNo = clsDailyDepoControl.PremPtyRecPLAc
                     .CrDr = TransactionNatureEnum.Credit
@@ -228,7 +228,7 @@ Partial Public Class bDailyTransactions
                     .Particulars = "Daily Deposit Premature Stationary Charges " & CStr(Accounts.DepositMaster.Acno) & "/" & CStr(Accounts.DepositMaster.DepositNumber)
 
                     If Not .IsValid Then ErrorStr = clsDailyTrans.ErrorStr : GenerateDailyDepoPaymentStationaryChargesVouchers = False : Exit Function
-                    .InsertUpdateRecord(DataUpdateEnum.InsertData)
+                    .InsertUpdateRecord(DataUpdateEnum.Insert)
 
                 End With
             Else

@@ -757,7 +757,7 @@ Partial Public Class bDailyTransactions : Inherits BusinessCommon : Implements I
                         AccountCurrentInRunTime.LockerAccount.AppropriationAmount = Math.Round(PLProposedAmt - FixAmt, 2)
                         AccountCurrentInRunTime.LockerAccount.AppropriationDate = objBankPara.WorkingDate
                     End If
-                    AccountCurrentInRunTime.LockerAccount.InsertUpdateRecord(DataUpdateEnum.Modified)
+                    AccountCurrentInRunTime.LockerAccount.InsertUpdateRecord(DataUpdateEnum.Update)
                     Locker = New bLocker
                     ' The locker is looked up by branch, type, number and status.
                     ' VoucherGenerated is reused to hold whether it was found.
@@ -769,7 +769,7 @@ Partial Public Class bDailyTransactions : Inherits BusinessCommon : Implements I
                             Locker.AppropriationAmount = Math.Round(PLProposedAmt - FixAmt, 2)
                             Locker.AppropriationDate = objBankPara.WorkingDate
                         End If
-                        Locker.InsertUpdateRecord(DataUpdateEnum.Modified)
+                        Locker.InsertUpdateRecord(DataUpdateEnum.Update)
                     End If
                 Catch ex As Exception
 

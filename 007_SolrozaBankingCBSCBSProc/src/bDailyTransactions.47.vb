@@ -453,7 +453,7 @@ Partial Public Class bDailyTransactions
                     End If
                 End If
 
-                If .BaseType <> CBSEnums.BaseTypeEnum.btGL Then
+                If .BaseType <> Solroza.Banking.CBS.Enums.EnumClass.BaseTypeEnum.btGL Then
                     If .AllowAccessFromOtherBranch = 0 Then
                         If gBranchCode(AcNo) <> BranchCode Then
                             isValidAccount = False
@@ -464,7 +464,7 @@ Partial Public Class bDailyTransactions
 
                 ' The inactive message is added only when some earlier check has already failed.
                 If isValidAccount = False Then
-                    If .IsInActive = CBSEnums.YesNoEnum.ynYes Then
+                    If .IsInActive = Solroza.Banking.CBS.Enums.EnumClass.YesNoEnum.Yes Then
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0027") & "|"
                     End If
                 End If
@@ -532,7 +532,7 @@ Partial Public Class bDailyTransactions
 
                 ' And binds tighter than Or. Remittance takes the account currency at any process
                 ' type, while negotiated instruments do so only at posting.
-                If (mvarVoucherTakenFrom = CBSEnums.ModuleTypesEnum.mtRemittance) Or (mvarVoucherTakenFrom = ModuleTypesEnum.mtNegotiatedInstruments _
+                If (mvarVoucherTakenFrom = Solroza.Banking.CBS.Enums.EnumClass.ModuleTypesEnum.mtRemittance) Or (mvarVoucherTakenFrom = ModuleTypesEnum.mtNegotiatedInstruments _
                             And TrnProcessType = TransProcessEnum.tsPosting) Then
                     mvarCurrencyCode = sAccountCurrency
 
@@ -549,7 +549,7 @@ Partial Public Class bDailyTransactions
                     End If
                 End If
 
-                If TrnProcessType = CBSEnums.TransProcessEnum.tsAuthorisation Then
+                If TrnProcessType = Solroza.Banking.CBS.Enums.EnumClass.TransProcessEnum.tsAuthorisation Then
                     If mvarCurrencyCode = "" Then
                         ' At authorisation, a blank transaction currency falls back to the entry
                         ' terminal's currency.
@@ -559,7 +559,7 @@ Partial Public Class bDailyTransactions
 
                 'Check TRansfer, trn currency
                 'specially for transfer credits
-                If mvarCrDr = CBSEnums.TransactionNatureEnum.dtContraDebit And (TrnProcessType = TransProcessEnum.tsAuthorisation _
+                If mvarCrDr = Solroza.Banking.CBS.Enums.EnumClass.TransactionNatureEnum.dtContraDebit And (TrnProcessType = TransProcessEnum.tsAuthorisation _
                     Or TrnProcessType = TransProcessEnum.tsRestore) Then
                     ' A contra debit at authorisation or restore is fixed to the account currency.
                     ' When the transfer debit currency is known, it must match.
@@ -572,7 +572,7 @@ Partial Public Class bDailyTransactions
                         End If
                     End If
                 End If
-                If mvarCrDr = CBSEnums.TransactionNatureEnum.dtContraCredit And (TrnProcessType = TransProcessEnum.tsAuthorisation _
+                If mvarCrDr = Solroza.Banking.CBS.Enums.EnumClass.TransactionNatureEnum.dtContraCredit And (TrnProcessType = TransProcessEnum.tsAuthorisation _
                     Or TrnProcessType = TransProcessEnum.tsRestore) Then
                     If TrfDrCurrencyCode <> "" Then
                         ' A contra credit takes the debit leg's currency, so both legs convert
@@ -584,7 +584,7 @@ Partial Public Class bDailyTransactions
                 'Currency will be Enterd or Identified 
                 'When TrnProcessType = CashierAuthorization 
                 'Cashier does not enter trn Currency
-                If mvarVoucherType = CBSEnums.VoucherTypesEnum.ptBulkCash Or mvarVoucherType = CBSEnums.VoucherTypesEnum.ptExcessCash Then
+                If mvarVoucherType = Solroza.Banking.CBS.Enums.EnumClass.VoucherTypesEnum.ptBulkCash Or mvarVoucherType = Solroza.Banking.CBS.Enums.EnumClass.VoucherTypesEnum.ptExcessCash Then
                     mvarCurrencyCode = sAccountCurrency
                 End If
 

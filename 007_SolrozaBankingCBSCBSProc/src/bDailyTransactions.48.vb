@@ -463,7 +463,7 @@ Partial Public Class bDailyTransactions
                         .AuthorisationNode = Me.AuthorisationNode
                         .TrnProcessType = TransProcessEnum.AdhocTrn
                         If .IsValid Then
-                            If .InsertUpdateRecord(DataUpdateEnum.NewRecord) Then
+                            If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                             Else
                                 mErrorstr = .ErrorStr
                             End If
@@ -512,7 +512,7 @@ Partial Public Class bDailyTransactions
             oDailyVch.AuthorisationNode = Me.AuthorisationNode
             oDailyVch.TrnProcessType = TransProcessEnum.AdhocTrn
             If oDailyVch.IsValid Then
-                If oDailyVch.InsertUpdateRecord(DataUpdateEnum.NewRecord) Then
+                If oDailyVch.InsertUpdateRecord(DataUpdateEnum.Insert) Then
                 Else
                     mErrorstr = oDailyVch.ErrorStr : Exit Function
                 End If

@@ -145,14 +145,14 @@ Public Class bDayEndRptExportPara
 
             ' GetRecord(0) replaces rsMain with the lookup result for code 0. That result supplies
             ' the columns NewRow needs.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert_Mode Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord(0)
             End If
 
             ' FillRs writes only to Rows(0). The added row therefore receives the properties only
             ' when the code 0 lookup returned no rows.
-            If UpdateMode = DataUpdateEnum.Insert_Mode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 dr = rsMain.NewRow()
                 rsMain.Rows.Add(dr)
             End If

@@ -216,11 +216,11 @@ Partial Public Class bDayEndSweepMst
         Try
             DayEndObj = New dDayEndSweepMst
 
-            If UpdateMode = DataUpdateEnum.Insert_Mode AndAlso rsMain Is Nothing Then
+            If UpdateMode = DataUpdateEnum.Insert AndAlso rsMain Is Nothing Then
                 rsMain = New DataTable
             End If
 
-            If UpdateMode = DataUpdateEnum.Insert_Mode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' This relies on no record existing with Auto 0. Then the new row becomes Rows(0)
                 ' for FillRs, and FillProperties does not overwrite the caller's properties.
                 Me.GetRecord(0)
@@ -231,7 +231,7 @@ Partial Public Class bDayEndSweepMst
 
             ' RecordChanges must run before FillRs. It compares the row's stored values with the
             ' new properties, and after FillRs they would be equal, so nothing would be logged.
-            If UpdateMode = DataUpdateEnum.Update_Mode Then
+            If UpdateMode = DataUpdateEnum.Update Then
                 RecordChanges()
             End If
 
@@ -242,9 +242,9 @@ Partial Public Class bDayEndSweepMst
             ' Fill properties incase of insert mode
             FillProperties()
 
-            If UpdateMode = DataUpdateEnum.Insert_Mode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' The history entry uses Auto as read back by FillProperties after the save.
-                ADDChangeHistory(BranchCode, "Auto", "Auto", CStr(Auto), "New Auto " & Auto, Auto, 0, OPR, OPR, DataUpdateEnum.Insert_Mode, CorrectedNode, Auto)
+                ADDChangeHistory(BranchCode, "Auto", "Auto", CStr(Auto), "New Auto " & Auto, Auto, 0, OPR, OPR, DataUpdateEnum.Insert, CorrectedNode, Auto)
             End If
 
             DayEndObj = Nothing

@@ -194,7 +194,7 @@ Public Class bDelChnlAccessLog : Inherits BusinessCommon
                 rsMain = New DataTable
                 GetRecord(0)
             End If
-            If UpdateMode = DataUpdateEnum.giDataUpdateInsertMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 nRow = rsMain.NewRow()
             End If
             FillRs()

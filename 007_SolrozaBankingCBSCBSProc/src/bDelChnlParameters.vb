@@ -181,11 +181,11 @@ Partial Public Class bDelChnlParameters : Inherits BusinessCommon
             db = New dDelChnlParameters
             ' For an insert, or when no table is held, rsMain is reloaded so that NewRow takes
             ' the table's columns. A blank row is then appended for FillRs to fill.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.giDataUpdateInsertMode Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord()
                 rsMain.Rows.Add(rsMain.NewRow)
-            ElseIf UpdateMode = DataUpdateEnum.giDataUpdateRecordChange Then
+            ElseIf UpdateMode = DataUpdateEnum.Update Then
                 ' RecordChanges must run before FillRs. It compares the stored values still in
                 ' row 0 with the properties, and after FillRs the two would already match.
                 RecordChanges()
@@ -194,7 +194,7 @@ Partial Public Class bDelChnlParameters : Inherits BusinessCommon
             l_ReturnValue = db.InsertUpdateRecord(rsMain)
             ' Only inserts get this single history entry. Updates in record-change mode are
             ' logged field by field in RecordChanges.
-            If UpdateMode = DataUpdateEnum.giDataUpdateInsertMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' An unset branch code (0) defaults to 9999, the same branch RecordChanges
                 ' uses.
                 If CorrectedBranchCode = 0 Then CorrectedBranchCode = 9999

@@ -1012,7 +1012,7 @@ Public Class bDelCnlHoRights
                 GetRecord()
             End If
 
-            If UpdateMode = EnumClass.DataUpdateEnum.FormAddMode Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ndr = rsMain.NewRow()
             End If
 

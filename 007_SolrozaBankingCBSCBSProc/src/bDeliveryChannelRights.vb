@@ -725,7 +725,7 @@ Public Class bDeliveryChannelRights
                 rsMain = New DataTable
                 Me.GetRecord(0)
             End If
-            If UpdateMode = EnumClass.DataUpdateEnum.adAddNew Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 rsMain.Rows.Add(rsMain.NewRow)
             End If
 

@@ -154,14 +154,14 @@ End Function
             vdbAcStatus = New dDenoParameters
             ' An add always reloads rsMain through GetRecord(0), so the new row gets that table's
             ' columns.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.dAdd Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord(0)
             End If
 
             ' FillRs writes to Rows(0), so the added row is the one filled only when GetRecord(0)
             ' returned no rows.
-            If UpdateMode = DataUpdateEnum.dAdd Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 Dim dbr As DataRow = rsMain.NewRow
                 rsMain.Rows.Add(dbr)
             End If

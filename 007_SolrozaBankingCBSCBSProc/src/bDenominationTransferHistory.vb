@@ -593,7 +593,7 @@ Public Class bDenominationTransferHistory
             ' earlier GetRecord on this same instance. If rsMain is Nothing, the table is reloaded
             ' with key 0 and no row is added, so Rows(0) in FillRs exists only if key 0 returned a
             ' row.
-            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.duAddNew Then
+            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' The result of this call is not checked. It replaces the empty table created
                 ' above with the table the data layer returns for key 0. When that table has no
@@ -603,7 +603,7 @@ Public Class bDenominationTransferHistory
                 Call GetRecord(0)
             End If
 
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.duAddNew Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 'Do not Delete this Code.
                 rsTemp = rsMain.NewRow
                 ' FillRs always writes to Rows(0), so the added row is the one saved only when the

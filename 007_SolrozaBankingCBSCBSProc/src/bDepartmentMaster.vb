@@ -116,7 +116,7 @@ Public Class bDepartmentMaster
                 GetRecord(Code, OrgCode)
             End If
 
-            If UpdateMode = DataUpdateEnum.dAdd Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 Dim dbr As DataRow = rsMain.NewRow
                 rsMain.Rows.Add(dbr)
             End If

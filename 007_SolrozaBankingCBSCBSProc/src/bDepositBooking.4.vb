@@ -1,4 +1,4 @@
-Imports Solroza.Banking.CBS.iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports System.Web
 
 Partial Public Class bDepositBooking

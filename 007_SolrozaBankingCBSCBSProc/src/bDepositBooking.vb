@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 
 Imports System.Transactions
-Imports iCBSEnum
+Imports Solroza.Banking.CBS.Enums
 Imports Solroza.Banking.CBS.Utils
 
 Partial Public Class bDepositBooking

@@ -348,7 +348,7 @@ Public Class bDepositInsurance
             ' The load comes before NewRow so that rsMain has the data layer's columns, which
             ' NewRow copies. If a row is found, FillProperties also runs and replaces the property
             ' values.
-            If UpdateMode = DataUpdateEnum.EnuInsert Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 If IsNothing(blnCstSecurityLine) Then
                     GetRecord(Acno, LimitNumber, SecuritySrNo, IsDummy, Nothing, Nothing, IsforDeposit)
                 Else

@@ -456,7 +456,7 @@ ErrHand:
                 End If
                 ' All changes above persist in this one update. A missing record returns False and
                 ' changes nothing.
-                MarkRDInstallmentReversal = Me.InsertUpdateRecord(DataUpdateEnum.UpdateOnly)
+                MarkRDInstallmentReversal = Me.InsertUpdateRecord(DataUpdateEnum.Update)
             End If
         Catch ex As Exception
             Throw VSTLError(ex, "MarkRDInstallmentReversal", g_modName)

@@ -38,9 +38,9 @@ Partial Public Class bDepositMaster
             End If
 
             ' Both descriptions come from the statistics lookup, keyed by the stored code.
-            mvarITCodeDesc = gStatisticsDescr(spStatictics.INTEREST_TRN_CODE, mvarITCode)
+            mvarITCodeDesc = gStatisticsDescr(Enums.iEnumClass.spStatictics.INTEREST_TRN_CODE, mvarITCode)
 
-            mvarAcStatusDesc = gStatisticsDescr(spStatictics.ACC_STATUS, mvarStatus)
+            mvarAcStatusDesc = gStatisticsDescr(Enums.iEnumClass.spStatictics.AccountStatus, mvarStatus)
 
         Catch ex As Exception
             Throw VSTLError(ex, "FillRelatedDescrProp", g_modName)

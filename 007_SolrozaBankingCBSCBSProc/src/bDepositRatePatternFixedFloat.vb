@@ -672,7 +672,7 @@ Public Class bDepositRatePatternFixedFloat : Inherits BusinessCommon
 
             ' One batch number is drawn for each save and shared by every field change logged
             ' below; it is drawn even when nothing has changed.
-            iBatchID = New bRunningNumbers().NextNumber(Enums.RunningNumbersEnum.IntChangeTrailNumber)
+            iBatchID = New bRunningNumbers().NextNumber(Enums.EnumClass.RunningNumbersEnum.IntChangeTrailNumber)
 
             With rsMain
                 Dim objChange As New bChangeHistory

@@ -1760,7 +1760,7 @@ Public Class bDepositTransactions
             ' rsMain starts as an empty DataTable from its declaration, so in update mode this
             ' branch is normally skipped and the table from the last lookup is reused. That lookup
             ' must have found a row, because FillRs writes Rows(0) and throws on an empty table.
-            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Add Then
+            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' NewRow and FillRs address columns by name, so rsMain must carry the record's
                 ' columns before a row can be added. This lookup with branch 0 and batch 0
@@ -1769,7 +1769,7 @@ Public Class bDepositTransactions
             End If
             ' On Add a blank row is appended. FillRs fills Rows(0), so the appended row is the one
             ' written only when the lookup above returned no rows.
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Add Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' The new row takes its columns from the table. FillRs then sets every column it
                 ' names.
                 rsMain.Rows.Add(rsMain.NewRow())

@@ -264,7 +264,7 @@ Partial Public Class bDisbursementSchedule
             MyData = New dDisbursementSchedule
 
             If rsMain Is Nothing Or _
-                UpdateMode = DataUpdateEnum.Add Then
+                UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' Called with zero account and number so that rsMain gets the table's columns
                 ' for NewRow.
@@ -704,7 +704,7 @@ NoUpdate:
                     ' fail.
                     myDailyTrn.MySplTrnObj.Particulars = String.Concat(PattArrApprChg1, "").Trim & "|" & String.Concat(PattArrApprChg2, "").Trim & "|" & cApprChg & "|" & String.Concat(PattArrRiskFundAmt1, "").Trim & "|" & String.Concat(PattArrRiskFundAmt2, "").Trim & "|" & cRiskFundAmt
                 End If
-                If myDailyTrn.InsertUpdateRecord(DataUpdateEnum.Add) Then
+                If myDailyTrn.InsertUpdateRecord(DataUpdateEnum.Insert) Then
                     DbTrnObj = New uDailyTransactions
                     DbTrnObj.Accounts = New bAccounts
                     With DbTrnObj
@@ -757,7 +757,7 @@ NoUpdate:
                     '--Voucher Part
                     Dim mangerPrivilege As Boolean = True
                     If mangerPrivilege Then
-                        If myDailyTrn.InsertUpdateRecord(DataUpdateEnum.Add) Then
+                        If myDailyTrn.InsertUpdateRecord(DataUpdateEnum.Insert) Then
                             ' The first leg's batch and scroll numbers are kept and reused on
                             ' the contra entry so both legs share them.
                             iBatchNumber = myDailyTrn.TDBatchNumber
@@ -806,7 +806,7 @@ NoUpdate:
                 myDailyTrn.ServiceTaxVoucherInfo = ""
                 myDailyTrn.MySplTrnObj = Nothing
                 '-- passing transaction
-                myDailyTrn.InsertUpdateRecord(DataUpdateEnum.Add)
+                myDailyTrn.InsertUpdateRecord(DataUpdateEnum.Insert)
             End If
         Catch ex As Exception
             Throw VSTLError(ex, "GenerateDisbVoucher", g_modName)

@@ -300,7 +300,7 @@ Public Class bDocumentDetails
                 GetRecord(Acno, LimitNumber, Nothing)
             End If
 
-            If UpdateMode = DataUpdateEnum.Add Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' The row must be added before FillRs, because FillRs writes into Rows(0).
                 rsMain.Rows.Add(rsMain.NewRow())
             End If

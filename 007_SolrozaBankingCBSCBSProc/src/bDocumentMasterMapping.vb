@@ -422,12 +422,12 @@ Public Class bDocumentMasterMapping
             ' On add, rsMain is reloaded through the record-number lookup with 0 so the table has
             ' its columns before NewRow is called. On update, rsMain must already hold the record
             ' from an earlier GetRecord call, because FillRs writes into row 0.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.CBSAdd Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable()
                 GetRecord(0)
             End If
 
-            If UpdateMode = DataUpdateEnum.CBSAdd Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 rsMain.Rows.Add(rsMain.NewRow)
             End If
 
@@ -471,7 +471,7 @@ Public Class bDocumentMasterMapping
                 IsValidMain = False 'Invalid Security Nature
                 Exit Function
             Else
-                If oCtrlData.GetRecord(spStatictics.IDX_CTRLSECURITYNATURE, SecurityNature, Nothing, "") Then
+                If oCtrlData.GetRecord(Enums.iEnumClass.spStatictics.IDX_CTRLSECURITYNATURE, SecurityNature, Nothing, "") Then
                     ' SecurityNatureDesc is set only when the lookup succeeds. It keeps its
                     ' earlier value on failure.
                     SecurityNatureDesc = oCtrlData.Descr

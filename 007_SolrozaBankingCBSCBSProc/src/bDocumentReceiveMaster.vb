@@ -399,12 +399,12 @@ Public Class bDocumentReceiveMaster
             ' row is appended. If that call returns a row, FillProperties copies it over every
             ' property the caller set, and FillRs then writes Rows(0), so a new record takes the
             ' caller's values only when GetRecord(0) finds nothing.
-            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.AddNew Then
+            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord(0)
             End If
 
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.AddNew Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain.Rows.Add(rsMain.NewRow())
             End If
 

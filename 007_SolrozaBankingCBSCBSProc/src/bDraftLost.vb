@@ -714,7 +714,7 @@ Public Class bDraftLost
                 If .GetRecord(BranchCode) Then
                     fGetLastRemitTransNo = IIf(IsDBNull(.LastRemitTransNo), 0, .LastRemitTransNo) + 1
                     .LastRemitTransNo = fGetLastRemitTransNo
-                    If .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.UpdateRecord) Then
+                    If .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update) Then
                     Else
                         ' Returns -1 when the branch is not found or the updated counter cannot be
                         ' saved.
@@ -773,7 +773,7 @@ Public Class bDraftLost
             ' When adding a record, an existing row for the instrument number is reused if one is
             ' found, so the save updates it. Otherwise an empty row is appended. This lookup
             ' always uses the pay-order type, whatever DDBCType holds.
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.AddNewRecord Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 rsMain = objDraftLost.GetRecord("", InstrumentNumber, Enums.EnumClass.RemittanceParam.V_PayOrders, OperationType, "")
                 If rsMain.Rows.Count = 0 Then
@@ -1517,7 +1517,7 @@ ExitProc:
 
                     ' The daily-transaction record is updated only after the pay order is saved.
                     ' It is tied to the pay order through its Auto_Renamed key.
-                    If .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.UpdateRecord) Then
+                    If .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update) Then
 
                         If OperationType = Enums.EnumClass.RemitTransOperationType.IS_PO Then
                             bcPoStatus = Enums.EnumClass.BCPOStatusEnum.IS_PO
@@ -1630,7 +1630,7 @@ ExitProc:
                     .TrnProcessType = Enums.EnumClass.TransProcessEnum.tpAutoCharges
                     .ServiceTaxVoucherInfo = ServiceTaxVoucherInfo
                     If .IsValid Then
-                        If .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.AddNewRecord) Then
+                        If .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert) Then
                             ' Each saved voucher appends "TrnAuto : AcNo   Amount" plus Cr or Dr
                             ' and a "|" to strVoucherStr. For example, voucher 57 on account
                             ' 101200000345 for 150 gives "57 : 101200000345   150Cr|".
@@ -1671,7 +1671,7 @@ ExitProc:
                             ' recorded twice.
                             .ServiceTaxVoucherInfo = ""
                             If .IsValid Then
-                                If .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.AddNewRecord) Then
+                                If .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert) Then
                                     strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < Enums.EnumClass.TransactionNatureEnum.tnCashDebit, "Cr", "Dr") & "|"
                                 Else
                                     ErrorStr = ErrorStr & .ErrorStr

@@ -511,7 +511,7 @@ Partial Public Class bECSMANDATE
                 rsMain = New DataTable
             End If
 
-            If UpdateMode = DataUpdateEnum.Adding Then
+            If UpdateMode = DataUpdateEnum.Insert Then
 
                 ' The "where 1=2" filter returns no rows, so rsMain gets the table's columns
                 ' without data. GetRecord then returns False and skips FillProperties, which keeps
@@ -522,7 +522,7 @@ Partial Public Class bECSMANDATE
                 rsMain.Rows.Add(drNew)
 
             End If
-            If UpdateMode = DataUpdateEnum.Editing Then
+            If UpdateMode = DataUpdateEnum.Update Then
                 ' Editing needs the row that GetRecord loaded. BranchCode is taken back from that
                 ' row, so a BranchCode changed on the object is not saved. With an empty table,
                 ' Rows(0) throws.
@@ -549,7 +549,7 @@ Partial Public Class bECSMANDATE
                 ' written as DBNull come back as 0 or "".
                 FillProperties()
                 If blnPass = False And blnReject = False Then
-                    If UpdateMode = DataUpdateEnum.Editing Then
+                    If UpdateMode = DataUpdateEnum.Update Then
                         If bFieldsUpdated = True Then
                             ' This is a second write, done only when bFieldsUpdated is set and the
                             ' reloaded Authorised is still 0. It sets Authorised to 2 directly in
@@ -564,7 +564,7 @@ Partial Public Class bECSMANDATE
             End If
 
             If blnrecordExists Then
-                If UpdateMode = DataUpdateEnum.Editing Then
+                If UpdateMode = DataUpdateEnum.Update Then
                 End If
             End If
             ' The flag is cleared so that it cannot carry into the next save.

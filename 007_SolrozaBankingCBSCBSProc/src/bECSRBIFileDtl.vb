@@ -461,7 +461,7 @@ Partial Public Class bECSRBIFileDtl : Inherits BusinessCommon
                 rsMain = New DataTable
             End If
 
-            If UpdateMode = EnumClass.DataUpdateEnum.NewRecord Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' A where 1=2 query returns no rows, only the column layout, so a blank row can be
                 ' added. GetRecord returns False here and leaves the properties untouched.
                 GetRecord(dbHelper.GetSelectQuery("ecsrbifiledtl") & " where 1=2")
@@ -469,7 +469,7 @@ Partial Public Class bECSRBIFileDtl : Inherits BusinessCommon
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)
 
-            ElseIf UpdateMode = EnumClass.DataUpdateEnum.ModifyRecord Then
+            ElseIf UpdateMode = EnumClass.DataUpdateEnum.Update Then
                 ' Modify needs rsMain already loaded by GetRecord or GetRecordForAutho. BranchCode
                 ' is reread from that row, so a changed BranchCode property is not saved.
                 BranchCode = rsMain.Rows(0)("BranchCode")
@@ -492,7 +492,7 @@ Partial Public Class bECSRBIFileDtl : Inherits BusinessCommon
                 FillProperties()
 
                 If Not blnPass And Not blnReject Then
-                    If UpdateMode = EnumClass.DataUpdateEnum.ModifyRecord Then
+                    If UpdateMode = EnumClass.DataUpdateEnum.Update Then
                         If bFieldsUpdated And Authorised = 0 Then
                             rsMain.Rows(0)("Authorised") = 2
                             UpdateFlag = oData.InsertUpdateRecord(rsMain)
@@ -666,7 +666,7 @@ Partial Public Class bECSRBIFileDtl : Inherits BusinessCommon
                     UpdateOK = True
                 End If
                 If UpdateOK = True Then
-                    UpdateMode = EnumClass.DataUpdateEnum.NewRecord
+                    UpdateMode = EnumClass.DataUpdateEnum.Insert
                     oDailyTrans.InsertUpdateRecord(UpdateMode)
                 End If
 
@@ -724,7 +724,7 @@ Partial Public Class bECSRBIFileDtl : Inherits BusinessCommon
                 ' call joins whatever batch the earlier calls left.
                 oDailyTrans.TDBatchNumber = mTDBatchNumber
                 oDailyTrans.ScrollID = mScrollID
-                UpdateMode = EnumClass.DataUpdateEnum.NewRecord
+                UpdateMode = EnumClass.DataUpdateEnum.Insert
 
                 oDailyTrans.InsertUpdateRecord(UpdateMode)
             End If
@@ -857,7 +857,7 @@ Partial Public Class bECSRBIFileDtl : Inherits BusinessCommon
             End If
             blnPass = True
             If blnPass Then
-                UpdateMode = EnumClass.DataUpdateEnum.NewRecord
+                UpdateMode = EnumClass.DataUpdateEnum.Insert
                 oDailyTrans.InsertUpdateRecord(UpdateMode)
                 ' Kept so the PL credit below lands in the same batch and scroll as the customer
                 ' debit.
@@ -903,7 +903,7 @@ Partial Public Class bECSRBIFileDtl : Inherits BusinessCommon
             oDailyTrans.SystemGenerated = 1
             oDailyTrans.TDBatchNumber = lClgTDBatchNumber
             oDailyTrans.ScrollID = lClgScrollID
-            UpdateMode = EnumClass.DataUpdateEnum.NewRecord
+            UpdateMode = EnumClass.DataUpdateEnum.Insert
             oDailyTrans.InsertUpdateRecord(UpdateMode)
             GenerateECSreturnChargesVoucher = True
         Catch ex As Exception
@@ -941,7 +941,7 @@ Partial Public Class bECSRBIFileDtl : Inherits BusinessCommon
                 ' Collected is total less pending. Charge 100 with 70 pending records 30
                 ' collected.
                 .CollectedAmount = mTotalChg - mPendingChg
-                AddRecToPendingCharges = .InsertUpdateRecord(EnumClass.DataUpdateEnum.NewRecord)
+                AddRecToPendingCharges = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
             End With
 
         Catch ex As Exception
@@ -1005,7 +1005,7 @@ Partial Public Class bECSRBIFileDtl : Inherits BusinessCommon
             oDailyTrans.Authorised = 1
             oDailyTrans.TrnProcessType = 5 ' ECS will not be purged ever 
             oDailyTrans.SystemGenerated = 1
-            oDailyTrans.InsertUpdateRecord(EnumClass.DataUpdateEnum.NewRecord)
+            oDailyTrans.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
 
 
             ' The second leg reuses every field set for the first and changes only account, side
@@ -1017,7 +1017,7 @@ Partial Public Class bECSRBIFileDtl : Inherits BusinessCommon
                 oDailyTrans.CrDr = EnumClass.TransactionNatureEnum.Debit_ByTransfer
             End If
             oDailyTrans.TrnType = 3
-            oDailyTrans.InsertUpdateRecord(EnumClass.DataUpdateEnum.NewRecord)
+            oDailyTrans.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
 
             GenerateReturnVoucher = True
 

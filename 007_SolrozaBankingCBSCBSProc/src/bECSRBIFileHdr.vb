@@ -227,7 +227,7 @@ Public Class bECSRBIFileHdr : Inherits BusinessCommon
                 rsMain = New DataTable
             End If
 
-            If (UpdateMode = Enums.EnumClass.DataUpdateEnum.New_Record) Then
+            If (UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert) Then
                 ' The always-false filter returns an empty table that still has the table's
                 ' columns, and one blank row is added to hold the new record. GetRecord
                 ' returns False here, and that result is not used.
@@ -236,7 +236,7 @@ Public Class bECSRBIFileHdr : Inherits BusinessCommon
                 rsMain.Rows.Add(nRow)
             End If
 
-            If (UpdateMode = Enums.EnumClass.DataUpdateEnum.Edit_Record) Then
+            If (UpdateMode = Enums.EnumClass.DataUpdateEnum.Update) Then
                 ' Edit mode needs rsMain to hold the row loaded by an earlier GetRecord, or
                 ' Rows(0) throws. BranchCode is reset from that row, so a changed BranchCode
                 ' property is not saved on edit.
@@ -259,7 +259,7 @@ Public Class bECSRBIFileHdr : Inherits BusinessCommon
             If (bResult) Then
                 FillProperties()
                 If (blnPass = False And blnReject = False) Then
-                    If (UpdateMode = Enums.EnumClass.DataUpdateEnum.Edit_Record) Then
+                    If (UpdateMode = Enums.EnumClass.DataUpdateEnum.Update) Then
                         If (bFieldsUpdated = True) Then
                             If (Authorised = 0) Then
                                 rsMain.Rows(0)("Authorised") = 2
@@ -272,7 +272,7 @@ Public Class bECSRBIFileHdr : Inherits BusinessCommon
 
 
             If (bResult = True) Then
-                If (UpdateMode = Enums.EnumClass.DataUpdateEnum.Edit_Record) Then
+                If (UpdateMode = Enums.EnumClass.DataUpdateEnum.Update) Then
                 End If
             End If
 

@@ -409,7 +409,7 @@ Public Class bECSRBIINVALIDTRANS
                 rsMain = New DataTable
             End If
 
-            If UpdateMode = EnumClass.DataUpdateEnum.AddMode Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
 
                 ' The condition 1=2 matches no rows, so this loads only the table schema. The
                 ' False result is expected here. The blank row added next is what FillRs writes
@@ -420,7 +420,7 @@ Public Class bECSRBIINVALIDTRANS
 
             End If
 
-            If UpdateMode = EnumClass.DataUpdateEnum.EditMode Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Update Then
 
                 ' Takes BranchCode from the loaded row, so a BranchCode set on the object before
                 ' an edit is replaced by the stored one. This line throws if rsMain has no row.
@@ -448,7 +448,7 @@ Public Class bECSRBIINVALIDTRANS
                 FillProperties()
 
                 If Not blnPass And Not blnReject Then
-                    If UpdateMode = EnumClass.DataUpdateEnum.EditMode Then
+                    If UpdateMode = EnumClass.DataUpdateEnum.Update Then
                         If bFieldsUpdated And Authorised = 0 Then
                             rsMain.Rows(0).Item("Authorised") = 2
                             InsertUpdateRecord = dbECSRBIINVALIDTRANS.InsertUpdateRecord(rsMain)

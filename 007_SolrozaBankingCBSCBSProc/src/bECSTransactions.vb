@@ -266,7 +266,7 @@ Public Class bECSTransactions
             If rsMain Is Nothing Then
                 rsMain = New DataTable
             End If
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.InsertData Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' The condition 1=2 matches no rows, so only the column schema is loaded. Because
                 ' GetRecord then returns False, the values the caller set on the properties are
                 ' kept.
@@ -277,7 +277,7 @@ Public Class bECSTransactions
                 Auto = GenerateAutoNo()
             End If
 
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.UpdateData Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Update Then
 
                 ' On update, the branch comes from the loaded row, so any BranchCode the caller
                 ' set is overwritten.
@@ -306,7 +306,7 @@ Public Class bECSTransactions
                 ''''need to uddate status after entry is recordded
                 If blnPass = False And blnReject = False Then
 
-                    If UpdateMode = Enums.EnumClass.DataUpdateEnum.UpdateData Then
+                    If UpdateMode = Enums.EnumClass.DataUpdateEnum.Update Then
                         ' The second save sets the value directly in the row without calling
                         ' FillRs, so every other column keeps what was just saved.
                         If bFieldsUpdated = True And Authorised = 0 Then

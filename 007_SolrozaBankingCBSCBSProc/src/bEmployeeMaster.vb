@@ -139,7 +139,7 @@ Public Class bEmployeeMaster
                 rsMain = New DataTable
                 Call GetRecord(Code, 0, 0)
             End If
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.InsertData Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 Dim drNewRow As DataRow = rsMain.NewRow
                 rsMain.Rows.Add(drNewRow)
             End If

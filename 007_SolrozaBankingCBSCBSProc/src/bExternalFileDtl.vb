@@ -299,11 +299,11 @@ Public Class bExternalFileDtl
             objData = New dExternalFileDtl
             ' An insert always starts from a fresh table, loaded for this branch and header with
             ' SrNo 0, because FillRs needs its columns.
-            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.InsertData Then
+            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord(mvarBranchCode, mvarExtFileHdrAuto, 0)
             End If
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.InsertData Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain.Rows.Add(rsMain.NewRow)
             End If
             FillRs()

@@ -105,7 +105,7 @@ Public Class bExternalLocation
             Dim blnResult As Boolean
             Dim objData As New dExternalLocation
             Dim drNewRow As DataRow
-            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.DataAddNew Then
+            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 Call GetRecord("")
                 drNewRow = rsMain.NewRow

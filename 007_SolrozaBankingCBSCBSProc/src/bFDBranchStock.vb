@@ -324,11 +324,11 @@ Public Class bFDBranchStock : Inherits BusinessCommon
             ' In add mode the table is reloaded through key 0 so that NewRow gets the table's
             ' columns. When no row has key 0, GetRecord returns before FillProperties, so the
             ' values the caller set are kept.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.dAdd Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord(0, Nothing)
             End If
-            If UpdateMode = DataUpdateEnum.dAdd Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' Both steps must run before FillRs. The entry date comes from the branch's
                 ' working date, and IsValidWithHOStock sets FDAuto, which FillRs then writes.
                 DispatchEntryDate = FetchWorkingDate(BranchCode)
@@ -494,7 +494,7 @@ Public Class bFDBranchStock : Inherits BusinessCommon
             If GetRecord(pAutoNo, Nothing) Then
                 ReceivedEntryDate = FetchWorkingDate(BranchCode)
                 ReceivedOpr = pOpr
-                MarkAsStockReceived = InsertUpdateRecord(DataUpdateEnum.dUpdate)
+                MarkAsStockReceived = InsertUpdateRecord(DataUpdateEnum.Update)
             End If
         Catch ex As Exception
             Throw VSTLError(ex, "MarkAsStockReceived", g_modName)
@@ -524,7 +524,7 @@ Public Class bFDBranchStock : Inherits BusinessCommon
                     Status = 9
                 End If
                 ' GetRecord above reloaded rsMain, so this update writes to the same row.
-                PassReject = InsertUpdateRecord(DataUpdateEnum.dUpdate)
+                PassReject = InsertUpdateRecord(DataUpdateEnum.Update)
             End If
         Catch ex As Exception
             Throw VSTLError(ex, "PassReject", g_modName)

@@ -330,7 +330,7 @@ ResumeHere:
                                     iDepositMaster.FiscalAmount = 0
                                 End If
                                 iDepositMaster.ProvisionDueDate = iDepositMaster.MaturityDate
-                                .InsertUpdateRecord(DataUpdateEnum.ModifyAll)
+                                .InsertUpdateRecord(DataUpdateEnum.Update)
                             End With
                         End If
                     End With

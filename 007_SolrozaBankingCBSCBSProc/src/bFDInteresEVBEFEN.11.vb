@@ -132,7 +132,7 @@ Partial Public Class bFDInteresEVBEFEN
                             End If
                             ' A pay order account overrides the HO voucher type set above.
                             If .Accounts.BaseType = AccountTypeEnum.PayOrderAc Then .VoucherType = VoucherTypesEnum.PayOrder
-                            If .InsertUpdateRecord(DataUpdateEnum.ForInsert) = True Then
+                            If .InsertUpdateRecord(DataUpdateEnum.Insert) = True Then
 
                             End If
                         End If

@@ -175,7 +175,7 @@ Partial Public Class bFDInteresEVBEFEN
                                 .Particulars = " Reverse of Agg. Interest Provision for Branch " & pBrCode & " Scheme : " & objDeposit.Scheme & "Old Prov. = " & vCurOldBrSchProvAmount & " New.Prov. " & vCurBrProvision
                             End If
                         End If
-                        bResult = .InsertUpdateRecord(DataUpdateEnum.Add)
+                        bResult = .InsertUpdateRecord(DataUpdateEnum.Insert)
                         If pIsFromApplyPrg = True Then
                             If bRevVch = True Then
                                 vstrVchStr = vstrVchStr & gAccountName(objTran.AcNo) & " (" & objTran.AcNo & ") Cr  " & pCurAmt & vbCrLf
@@ -214,7 +214,7 @@ Partial Public Class bFDInteresEVBEFEN
                                 If vlngDailyScrollId <> 0 Then
                                     .ScrollID = vlngDailyScrollId
                                 End If
-                                bResult = .InsertUpdateRecord(DataUpdateEnum.Add)
+                                bResult = .InsertUpdateRecord(DataUpdateEnum.Insert)
                                 If pIsFromApplyPrg = True Then
                                     If bRevVch = True Then
                                         vstrVchStr = vstrVchStr & gAccountName(objTran.AcNo) & " - (" & objTran.AcNo & ") Dr  " & pCurAmt & vbCrLf
@@ -291,7 +291,7 @@ Partial Public Class bFDInteresEVBEFEN
                     .ScrollID = vlngDailyScrollId
                 End If
                 ' The payable leg is posted only if the first leg inserted.
-                If .InsertUpdateRecord(DataUpdateEnum.Add) = True Then
+                If .InsertUpdateRecord(DataUpdateEnum.Insert) = True Then
                     If pReverseProv = True Then
                         .CrDr = TransactionNatureEnum.Debit
                         .Particulars = " Reverse for Interest Provision on Int. Apply in " & vintPLAcNo & "/" & objDeposit.DepositNumber
@@ -312,7 +312,7 @@ Partial Public Class bFDInteresEVBEFEN
                         If vlngDailyScrollId <> 0 Then
                             .ScrollID = vlngDailyScrollId
                         End If
-                        .InsertUpdateRecord(DataUpdateEnum.Add)
+                        .InsertUpdateRecord(DataUpdateEnum.Insert)
 
                     End If
                 End If
@@ -370,7 +370,7 @@ Partial Public Class bFDInteresEVBEFEN
                 .TDBatchNumber = vlngTDBatchNumber
                 'Net flow arrangement is there so we have to insert data as Offline
                 .TrnProcessType = TransProcessEnum.ExecutionThroughTrialBal
-                .InsertUpdateRecord(DataUpdateEnum.Add)
+                .InsertUpdateRecord(DataUpdateEnum.Insert)
             End With
             objTran = Nothing
 
@@ -461,7 +461,7 @@ Partial Public Class bFDInteresEVBEFEN
                 If vlngTDBatchNumber <> 0 Then
                     .TDBatchNumber = vlngTDBatchNumber
                 End If
-                If .InsertUpdateRecord(DataUpdateEnum.Add) = True Then
+                If .InsertUpdateRecord(DataUpdateEnum.Insert) = True Then
                     ' The first successful insert fills vlngTDBatchNumber, and later postings
                     ' reuse it. This method only fills it while it is zero.
                     If vlngTDBatchNumber = 0 Then
@@ -493,7 +493,7 @@ Partial Public Class bFDInteresEVBEFEN
                         If vlngTDBatchNumber <> 0 Then
                             .TDBatchNumber = vlngTDBatchNumber
                         End If
-                        If .InsertUpdateRecord(DataUpdateEnum.Add) = True Then
+                        If .InsertUpdateRecord(DataUpdateEnum.Insert) = True Then
                             If vlngTDBatchNumber = 0 Then
                                 vlngTDBatchNumber = .TDBatchNumber
                             End If

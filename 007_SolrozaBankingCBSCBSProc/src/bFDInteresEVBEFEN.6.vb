@@ -100,7 +100,7 @@ Partial Public Class bFDInteresEVBEFEN
                     .TDBatchNumber = vlngTDBatchNumber
                 End If
 
-                If .InsertUpdateRecord(DataUpdateEnum.InsertData) Then
+                If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                     pAcqName = .Accounts.Name
                     ' The scroll and batch numbers come from the first successful insert and are
                     ' kept in class fields. Every later entry in the run, including later calls,
@@ -130,7 +130,7 @@ Partial Public Class bFDInteresEVBEFEN
                             End If
 
                             If lIntPayableAcc <> lAcNo Then
-                                If Not .InsertUpdateRecord(DataUpdateEnum.InsertData) Then
+                                If Not .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                     PostForCummPartyApply = False
                                 End If
                             End If
@@ -157,7 +157,7 @@ ExitForPaying:
                                 .TDBatchNumber = vlngTDBatchNumber
                             End If
                             .TrnProcessType = TransProcessEnum.InterestProcessing
-                            If Not .InsertUpdateRecord(DataUpdateEnum.InsertData) Then
+                            If Not .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                             End If
                         End If
                     End If
@@ -287,7 +287,7 @@ ExitForPaying:
                                 ' Only inserts that succeed add to the total and to the "acno=pct
                                 ' / " list. This keeps the contra debit equal to what was actually
                                 ' credited.
-                                If .InsertUpdateRecord(DataUpdateEnum.InsertData) Then
+                                If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                     lCurTotAmount = lCurTotAmount + lCurAmount
                                     aAcNoPCT = aAcNoPCT & aSplitAcNo(i) & "=" & aSplitPCT(i) & " / "
                                 End If
@@ -313,7 +313,7 @@ ExitForNonCumm:
                                 .Particulars = objDeposit.Acno & "- Interest distributed on " & objDeposit.DepositAmount & " from Int.Paid A/c " & lIntPaidAcc
                                 .TrnProcessType = TransProcessEnum.InterestProcessing
 
-                                If Not .InsertUpdateRecord(DataUpdateEnum.InsertData) Then
+                                If Not .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                 End If
 
                                 ' When a separate, non-zero interest-payable GL exists, the
@@ -339,7 +339,7 @@ ExitForNonCumm:
                                     .Particulars = aAcNoPCT & "- Interest distributed into" & aAcNoPCT
                                     .TrnType = TransactionsEnum.InterestPayCreditedForMember
                                     .TrnProcessType = TransProcessEnum.InterestProcessing
-                                    If Not .InsertUpdateRecord(DataUpdateEnum.InsertData) Then
+                                    If Not .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                     End If
 
                                 End If
@@ -403,7 +403,7 @@ ExitForProc:
                         .DenominationFlag = 1
                         .ScrollID = vlngDailyScrollId
                         .TrnProcessType = TransProcessEnum.InterestProcessing
-                        .InsertUpdateRecord(DataUpdateEnum.InsertData)
+                        .InsertUpdateRecord(DataUpdateEnum.Insert)
                     End With
                 End If
             End If

@@ -114,7 +114,7 @@ Partial Public Class bFDInteresEVBEFEN
                 .IsEntryFromIntApply = True
                 ' Returns only what the insert reports; a failed insert gives False, not an
                 ' exception.
-                If .InsertUpdateRecord(DataUpdateEnum.eInsertData) = True Then
+                If .InsertUpdateRecord(DataUpdateEnum.Insert) = True Then
                     AddRecToTDSMaster = True
                 Else
                     AddRecToTDSMaster = False

@@ -576,7 +576,7 @@ Partial Public Class bFDInteresEVBEFEN
                                 End If
                                 UpdateDepositMst(vCurDueDate, vCurNonWorkingDayProv, 2, False, 0, 0, 0)
 
-                                objDeposit.InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateAll)
+                                objDeposit.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
 
                             ElseIf vblnIsCalledFromDayBegin Then
                                 ' From day begin, the provision already held on the deposit is
@@ -584,7 +584,7 @@ Partial Public Class bFDInteresEVBEFEN
                                 PostForPartyProv(pAcNo, objDeposit.InterestProvision, objDeposit.BranchCode, True, False)
                                 UpdateDepositMst(vCurDueDate, vCurNonWorkingDayProv, 2, True, TDS, 0, vnTotDistAmt)
 
-                                objDeposit.InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateAll)
+                                objDeposit.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                             End If
 
                         End With

@@ -3,7 +3,7 @@ Option Explicit On
 
 Imports Solroza.Banking.CBS.Enums.EnumClass
 Imports Solroza.Banking.CBS.CBSData
-Imports Solroza.Banking.CBS.CBSEnums
+Imports Solroza.Banking.CBS.Enums
 
 Partial Public Class bFDInteresEVBEFEN
     Inherits BusinessCommon

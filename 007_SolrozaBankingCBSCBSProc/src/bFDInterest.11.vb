@@ -271,7 +271,7 @@ Partial Public Class bFDInterest
                         .EntryNode = mvarNodeid
                         .AuthorisationNode = mvarNodeid
 
-                        .InsertUpdateRecord(DataUpdateEnum.MonthEndInsert)
+                        .InsertUpdateRecord(DataUpdateEnum.Insert)
 
                         ' Cleared after the ledger debit so the next account-type 81 credit opens
                         ' a new scroll, whose id is captured after its insert. Rows are taken in
@@ -304,7 +304,7 @@ Partial Public Class bFDInterest
 
                         ' The deposit record is adjusted only when the reversal voucher was
                         ' inserted.
-                        If .InsertUpdateRecord(DataUpdateEnum.MonthEndInsert) = True Then
+                        If .InsertUpdateRecord(DataUpdateEnum.Insert) = True Then
 
                             If vlngDailyScrollId = 0 Then
                                 vlngDailyScrollId = .ScrollID
@@ -337,7 +337,7 @@ Partial Public Class bFDInterest
                                     .FiscalAmount = 0
                                 End If
                                 .ProvisionDueDate = .MaturityDate
-                                .InsertUpdateRecord(DataUpdateEnum.MonthEndUpdate)
+                                .InsertUpdateRecord(DataUpdateEnum.Update)
                             End With
 
                         End If

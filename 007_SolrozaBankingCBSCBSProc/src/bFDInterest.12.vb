@@ -30,7 +30,7 @@ Partial Public Class bFDInterest
                 .CRDr = 1
                 .Authorised = 1
                 .DepNo = iDepNo
-                GenerateFDIntthroughECS = .InsertUpdateRecord(DataUpdateEnum.InsertData)
+                GenerateFDIntthroughECS = .InsertUpdateRecord(DataUpdateEnum.Insert)
             End With
         Catch ex As Exception
             Throw VSTLError(ex, "GenerateFDIntthroughECS", g_modName)
@@ -206,7 +206,7 @@ Partial Public Class bFDInterest
                     ' system-generated, pre-authorised entry.
                     .EntryNode = mvarNodeid
                     .AuthorisationNode = mvarNodeid
-                    If .InsertUpdateRecord(DataUpdateEnum.InsertData) Then
+                    If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
 
                     End If
                 End With

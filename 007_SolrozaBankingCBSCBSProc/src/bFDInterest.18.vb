@@ -1,7 +1,7 @@
 Option Strict Off
 Option Explicit On
 
-Imports iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports Solroza.Banking.CBS.CBSData
 
 Partial Public Class bFDInterest

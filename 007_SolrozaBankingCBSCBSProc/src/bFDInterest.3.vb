@@ -9,7 +9,7 @@ Imports Constants.ParameterInfo
 Imports Solroza.Banking.Accounts.Accounts.bConstants
 Imports Solroza.Banking.Accounts.Accounts.bParameterInfo.ParameterSavingGroups
 Imports Solroza.Banking.Accounts.Accounts.bParameterInfo
-Imports Solroza.Banking.CBS.CBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports Solroza.Banking.CBS.CBSCommon
 Imports System.Transactions
 

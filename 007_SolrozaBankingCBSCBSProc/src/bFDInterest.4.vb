@@ -649,7 +649,7 @@ ship_rdate:
                                         .FromDate = objDeposit.ProvisionDate
                                         .ToDate = IntDate
                                         .TDSAmount = decTDSAmount
-                                        .InsertUpdateRecord(EnumClass.DataUpdateEnum.INSERTRECORD)
+                                        .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                     End With
                                 Else
                                     ' In projection mode a projection row is written for every
@@ -673,7 +673,7 @@ ship_rdate:
                                                 .FromDate = objDeposit.ProvisionDate
                                                 .ToDate = IntDate
                                                 .TDSAmount = decTDSAmount
-                                                .InsertUpdateRecord(EnumClass.DataUpdateEnum.INSERTRECORD)
+                                                .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                             End With
                                         Else
 
@@ -693,7 +693,7 @@ ship_rdate:
                                                 .FromDate = objDeposit.ProvisionDate
                                                 .ToDate = IntDate
                                                 .TDSAmount = decTDSAmount
-                                                .InsertUpdateRecord(EnumClass.DataUpdateEnum.INSERTRECORD)
+                                                .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                             End With
 
                                         End If
@@ -870,7 +870,7 @@ ship_rdate:
                                                         objDeposit.TDSReceived = objDeposit.TDSReceived + Val(drTransferTable("TDSAmt") & "")
 
                                                         objDeposit.mIsForIntCalc = True
-                                                        objDeposit.InsertUpdateRecord(EnumClass.DataUpdateEnum.UPDATERECORD)
+                                                        objDeposit.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                                                     End If
 
                                                     AddRecToTDSMaster(Val(drTransferTable("IntAmt") & ""), Val(drTransferTable("TDSAmt") & ""), sngTDSRate)

@@ -531,7 +531,7 @@ Partial Public Class bFDInterest
 
                                 UpdateDepositMst(CDate(dtTillDate1), vnTotIntAmt, 2, False, 0, 0, 0, 0)
 
-                                objDeposit.InsertUpdateRecord(DataUpdateEnum.RecUpdate)
+                                objDeposit.InsertUpdateRecord(DataUpdateEnum.Update)
 
                             ElseIf vblnIsCalledFromDayBegin = True Then
 
@@ -541,7 +541,7 @@ Partial Public Class bFDInterest
 
                                 UpdateDepositMst(CDate(dtTillDate1), vnTotIntAmt, 2, True, ProvInt, 0, vnTotDistAmt, 0)
 
-                                objDeposit.InsertUpdateRecord(DataUpdateEnum.RecUpdate)
+                                objDeposit.InsertUpdateRecord(DataUpdateEnum.Update)
 
                             End If
 

@@ -239,7 +239,7 @@ FD:
                         ' The debit joins the scroll opened by the preceding credit reversals. The
                         ' id is then cleared so the next credits start a new scroll.
                         If vlngDailyScrollId <> 0 Then .ScrollID = vlngDailyScrollId
-                        .InsertUpdateRecord(DataUpdateEnum.Create)
+                        .InsertUpdateRecord(DataUpdateEnum.Insert)
                         vlngDailyScrollId = 0
                     Else
                         If rsrow("AcType") = 81 Then
@@ -262,7 +262,7 @@ FD:
                             .Authorised = 1
                             .TrnProcessType = TransProcessEnum.System
                             .ScrollID = vlngDailyScrollId
-                            If .InsertUpdateRecord(DataUpdateEnum.Create) Then
+                            If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                 ' The first successful credit supplies the scroll id and TD batch
                                 ' number that later vouchers reuse.
                                 If vlngDailyScrollId = 0 Then vlngDailyScrollId = .ScrollID
@@ -287,7 +287,7 @@ FD:
                                     Else : .FiscalAmount = 0
                                     End If
                                     .ProvisionDueDate = .MaturityDate
-                                    .InsertUpdateRecord(DataUpdateEnum.Modify)
+                                    .InsertUpdateRecord(DataUpdateEnum.Update)
                                 End With
                             End If
                         End If
@@ -435,7 +435,7 @@ FD:
                 .Spr = mvarOperator
                 .Authorised = AuthorisationStatusEnum.Authorised
                 .DepNo = iDepNo
-                GenerateFDIntthroughECS = .InsertUpdateRecord(DataUpdateEnum.Create)
+                GenerateFDIntthroughECS = .InsertUpdateRecord(DataUpdateEnum.Insert)
             End With
         Catch ex As Exception
             Throw VSTLError(ex, THIS_PROC_NAME, g_modName)

@@ -71,7 +71,7 @@ Partial Public Class bFDInterest_Old : Inherits BusinessCommon
 
                 ' The first successful insert fixes the scroll and batch numbers; every later
                 ' entry, in this call and later calls on this object, shares them.
-                If .InsertUpdateRecord(DataUpdateEnum.InsertRec) Then
+                If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                     ' The account name captured here is the fallback remitter and favouring name
                     ' for cheques and drafts below.
                     vBankParticulars = .Accounts.Name
@@ -95,7 +95,7 @@ Partial Public Class bFDInterest_Old : Inherits BusinessCommon
                                 .TrnProcessType = TransProcessEnum.DayBegin
                             End If
                             If Not (vIntPayableGL = lDepositGL) Then
-                                If .InsertUpdateRecord(DataUpdateEnum.InsertRec) Then
+                                If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                 Else
                                     PostForCummPartyApplyForCloseAc = False
                                 End If
@@ -118,7 +118,7 @@ Partial Public Class bFDInterest_Old : Inherits BusinessCommon
                         .AcNo = vIntPayableGL
                         .ScrollID = vlngDailyScrollId
                         .TrnProcessType = TransProcessEnum.DayBegin
-                        If .InsertUpdateRecord(DataUpdateEnum.InsertRec) Then
+                        If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                         End If
                     End If
                 End If
@@ -250,7 +250,7 @@ Partial Public Class bFDInterest_Old : Inherits BusinessCommon
 
                             ' Only accounts whose insert succeeds count toward the balancing total
                             ' and the description.
-                            If .InsertUpdateRecord(DataUpdateEnum.InsertRec) Then
+                            If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                 vDistAmt1 = vDistAmt1 + vDistAmt
                                 vDiscription = vDiscription & vMulAcNo(vIndex) & "=" & vMulIRate(vIndex) & " / "
                             End If
@@ -273,7 +273,7 @@ NextRecord:
                         .CrDr = TransactionNatureEnum.Credit
                         .Particulars = objDeposit.Acno & "- Interest distributed on " & objDeposit.DepositAmount & " from Int.Paid A/c " & vIntPaidGL
                         .TrnProcessType = TransProcessEnum.DayBegin
-                        If .InsertUpdateRecord(DataUpdateEnum.InsertRec) Then
+                        If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                         End If
 
                         ' When a separate payable GL exists, the deposit account also gets a
@@ -297,7 +297,7 @@ NextRecord:
                             .TrnType = 26
 
                             .TrnProcessType = TransProcessEnum.DayBegin
-                            If .InsertUpdateRecord(DataUpdateEnum.InsertRec) Then
+                            If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                             End If
                         End If
                     End If

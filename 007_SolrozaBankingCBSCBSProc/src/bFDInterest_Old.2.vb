@@ -371,7 +371,7 @@ Partial Public Class bFDInterest_Old
                                         .InterestAmount = TmpApplyProvAmount
                                         .TDSAmount = TmpTDS
                                         .DueInterest = objDeposit.InterestAmount
-                                        .InsertUpdateRecord(EnumClass.DataUpdateEnum.DataInsertion)
+                                        .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                     End With
                                 End If
 
@@ -445,7 +445,7 @@ Partial Public Class bFDInterest_Old
                                         vCurOldBrSchProvAmount = vCurOldBrSchProvAmount + objDeposit.InterestProvision
 
                                         Call UpdateDepositMst(TempProvDate, TmpApplyProvAmount, 2, False, 0, 0, 0, 0)
-                                        objDeposit.InsertUpdateRecord(EnumClass.DataUpdateEnum.DataUpdation)
+                                        objDeposit.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
 
                                     ElseIf vblnIsCalledFromDayBegin Then
 
@@ -454,7 +454,7 @@ Partial Public Class bFDInterest_Old
                                         Call PostForPartyProv(pAcNo, objDeposit.InterestProvision, objDeposit.BranchCode, True, False)  '- for the day beging we have to reverse the existing provision and booked so we need to pass IsRevrse = True
 
                                         Call UpdateDepositMst(TempProvDate, TmpApplyProvAmount, 2, True, TmpTDS, 0, vnTotDistAmt, TDSCutFromProv)
-                                        objDeposit.InsertUpdateRecord(EnumClass.DataUpdateEnum.DataUpdation)
+                                        objDeposit.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                                     End If
                                 End If
                             End With

@@ -158,7 +158,7 @@ Partial Public Class bFDInterest_Old
                 objTDSMaster.TDSOperationsType = TDSOperationsEnum.Accounting
                 objTDSMaster.IsEntryFromIntApply = True
                 ' The result of the insert is returned as the function result.
-                If objTDSMaster.InsertUpdateRecord(DataUpdateEnum.EnumInserted) = True Then
+                If objTDSMaster.InsertUpdateRecord(DataUpdateEnum.Insert) = True Then
                     AddRecToTDSMaster = True
                 Else
                     AddRecToTDSMaster = False

@@ -455,14 +455,14 @@ Partial Public Class bFDInterest_Old
                                 End If
 
                                 UpdateDepositMst(tdate, ProvAmount, 2, False, 0, 0, 0, 0)
-                                objDeposit.InsertUpdateRecord(DataUpdateEnum.UpdateRecord)
+                                objDeposit.InsertUpdateRecord(DataUpdateEnum.Update)
 
                             ElseIf vblnIsCalledFromDayBegin = True Then
                                 ' The day-begin path posts the provision already stored on the
                                 ' record before writing this run's provision.
                                 PostForPartyProv(pAcNo, objDeposit.InterestProvision, objDeposit.BranchCode, True)
                                 UpdateDepositMst(tdate, ProvAmount, 2, True, vnCalcTDS, 0, vnTotDistAmt, 0)
-                                objDeposit.InsertUpdateRecord(DataUpdateEnum.UpdateRecord)
+                                objDeposit.InsertUpdateRecord(DataUpdateEnum.Update)
                             End If
                         End With
                     End If

@@ -398,7 +398,7 @@ Public Class bFDODActivation
             .LimitEffectiveDate = vrFDODAct(i).LimitEffectiveDate
             .FDODIntRate = Val(CStr(vrFDODAct(i).crDepODRate))
             .SecurityCode = SecurityCode
-            .InsertUpdateRecord(DataUpdateEnum.NewDataMode)
+            .InsertUpdateRecord(DataUpdateEnum.Insert)
           End With
         Next i
       End If
@@ -532,7 +532,7 @@ Public Class bFDODActivation
             .Authorised = 0
             .MarginPercentage = vrFDODDtl(intLoop).Margin
             .StockValue = rsDepTmp.Rows(0).Item("DepositAmount")
-            .InsertUpdateRecord(DataUpdateEnum.NewDataMode)
+            .InsertUpdateRecord(DataUpdateEnum.Insert)
             ' This is written back through the ByRef array so that PassReject can store the
             ' limit number on the batch rows. When a deposit is split across lines, the number
             ' of the last limit created remains.
@@ -552,55 +552,55 @@ Public Class bFDODActivation
               .FieldNumber = 1
               .Caption = "A/c No"
               .ValueN = vrFDODDtl(intLoop).dblDepAcno
-              .InsertUpdateRecord(DataUpdateEnum.NewDataMode)
+              .InsertUpdateRecord(DataUpdateEnum.Insert)
               .FieldNumber = 2
               .Caption = "Deposit Number"
               .ValueN = rsDepTmp.Rows(0).Item("DepositNumber")
-              .InsertUpdateRecord(DataUpdateEnum.NewDataMode)
+              .InsertUpdateRecord(DataUpdateEnum.Insert)
               .FieldNumber = 3
               .Caption = "Receipt Number"
               .ValueN = 0
               .ValueV = rsDepTmp.Rows(0).Item("ReceiptNumber").ToString
-              .InsertUpdateRecord(DataUpdateEnum.NewDataMode)
+              .InsertUpdateRecord(DataUpdateEnum.Insert)
               .FieldNumber = 4
               .Caption = "Deposit Amount"
               .ValueV = ""
               .ValueN = rsDepTmp.Rows(0).Item("DepositAmount")
-              .InsertUpdateRecord(DataUpdateEnum.NewDataMode)
+              .InsertUpdateRecord(DataUpdateEnum.Insert)
               .FieldNumber = 5
               .Caption = "Deposit Date"
               .ValueN = 0
               .ValueV = ""
               .ValueD = rsDepTmp.Rows(0).Item("DepositDate")
-              .InsertUpdateRecord(DataUpdateEnum.NewDataMode)
+              .InsertUpdateRecord(DataUpdateEnum.Insert)
               .FieldNumber = 6
               .Caption = "Maturity Date"
               .ValueN = 0
               .ValueV = ""
               .ValueD = rsDepTmp.Rows(0).Item("MaturityDate")
-              .InsertUpdateRecord(DataUpdateEnum.NewDataMode)
+              .InsertUpdateRecord(DataUpdateEnum.Insert)
               .FieldNumber = 7
               .Caption = "Maturity Amount"
               .ValueD = Nothing
               .ValueV = ""
               .ValueN = Val(rsDepTmp.Rows(0).Item("MaturityAmount") & "")
-              .InsertUpdateRecord(DataUpdateEnum.NewDataMode)
+              .InsertUpdateRecord(DataUpdateEnum.Insert)
               .FieldNumber = 8
               .Caption = "Interest Rate"
               .ValueV = ""
               .ValueN = rsDepTmp.Rows(0).Item("Interestrate")
-              .InsertUpdateRecord(DataUpdateEnum.NewDataMode)
+              .InsertUpdateRecord(DataUpdateEnum.Insert)
               .FieldNumber = 9
               .Caption = "Interest Amount"
               .ValueN = 0
               .ValueV = ""
-              .InsertUpdateRecord(DataUpdateEnum.NewDataMode)
+              .InsertUpdateRecord(DataUpdateEnum.Insert)
               .FieldNumber = 99
               .Caption = "Security Value"
               .ValueV = ""
               ' Field 99 records the activated amount, not the deposit amount.
               .ValueN = vrFDODDtl(intLoop).crActivatedAmt
-              .InsertUpdateRecord(DataUpdateEnum.NewDataMode)
+              .InsertUpdateRecord(DataUpdateEnum.Insert)
             End With
 
             rsDepTmp.Clear()
@@ -665,7 +665,7 @@ Public Class bFDODActivation
         End If
         .Indicator = 0
         .Authorised = 0
-        .InsertUpdateRecord(DataUpdateEnum.NewDataMode)
+        .InsertUpdateRecord(DataUpdateEnum.Insert)
       End With
     Catch ex As Exception
       Throw VSTLError(ex, "UpdateLienAccount", g_modName)
@@ -714,7 +714,7 @@ Public Class bFDODActivation
       With objBankCreditLine
         If .GetRecord(BankCrLineNo) Then
           .UsedAmount = .UsedAmount + crUpdateAmount
-          .InsertUpdateRecord(DataUpdateEnum.EditDataMode)
+          .InsertUpdateRecord(DataUpdateEnum.Update)
         End If
       End With
       objBankCreditLine = Nothing
@@ -796,7 +796,7 @@ Public Class bFDODActivation
         'Update Defined Functionality
         objBusIntRateMaster.Amount5 = crTotalAmount
         objBusIntRateMaster.Rate5 = ApplicableIntRate
-        objBusIntRateMaster.InsertUpdateRecord(DataUpdateEnum.EditDataMode)
+        objBusIntRateMaster.InsertUpdateRecord(DataUpdateEnum.Update)
       Else
         'Create Defined Functionality
         objBusIntRateMaster.Acno = Acno
@@ -808,7 +808,7 @@ Public Class bFDODActivation
         objBusIntRateMaster.CreationDate = mWorkingDate
         objBusIntRateMaster.StartingDate = mWorkingDate
         objBusIntRateMaster.EndingDate = "31-Dec-2025"
-        objBusIntRateMaster.InsertUpdateRecord(DataUpdateEnum.NewDataMode)
+        objBusIntRateMaster.InsertUpdateRecord(DataUpdateEnum.Insert)
       End If
     Catch ex As Exception
       Throw VSTLError(ex, "UpdateIntRateMaster", g_modName)
@@ -1051,7 +1051,7 @@ Public Class bFDODActivation
           ' overlap.
           objBusIntRateMaster.EndingDate = DateAdd(DateInterval.Day, -1, CreationDate)
           objBusIntRateMaster.Authorised = 0
-          objBusIntRateMaster.InsertUpdateRecord(DataUpdateEnum.EditDataMode)
+          objBusIntRateMaster.InsertUpdateRecord(DataUpdateEnum.Update)
         Else
           ' With no existing rates, the whole total becomes a single slab at the applicable
           ' rate.
@@ -1110,7 +1110,7 @@ Public Class bFDODActivation
         objBusIntRateMaster.Authorised = 0
         objBusIntRateMaster.StartingDate = CreationDate
         objBusIntRateMaster.EndingDate = "31-Dec-2099"
-        objBusIntRateMaster.InsertUpdateRecord(DataUpdateEnum.NewDataMode)
+        objBusIntRateMaster.InsertUpdateRecord(DataUpdateEnum.Insert)
         UpdateMultipleInterestRate = True
       End With
     Catch ex As Exception

@@ -395,7 +395,7 @@ Partial Public Class bFDODActivationTable
             dataObj = New dFDODActivationTable
             ' Or does not short-circuit, but both operands are cheap comparisons, so evaluating
             ' both is harmless.
-            If rsMain Is Nothing Or UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.dAddmode Then
+            If rsMain Is Nothing Or UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' Fetches batch 0, serial 0 to get the table's column layout. If such a row
                 ' exists, FillProperties runs and overwrites the caller's property values before
@@ -405,7 +405,7 @@ Partial Public Class bFDODActivationTable
 
             ' The appended row is at the end of the table. FillRs always writes row 0, so this
             ' lines up only when the fetch above returned no rows.
-            If UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.dAddmode Then rsMain.Rows.Add(rsMain.NewRow)
+            If UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.Insert Then rsMain.Rows.Add(rsMain.NewRow)
 
             FillRs()
 

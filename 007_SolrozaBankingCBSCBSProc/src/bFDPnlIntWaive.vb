@@ -284,7 +284,7 @@ Public Class bFDPnlIntWaive
             ' The insert path loads with keys 0 and 0 so that rsMain gets the data layer's columns
             ' for NewRow. FillRs writes Rows(0), so the added row is only the one filled when that
             ' lookup returns no rows.
-            If UpdateMode = DataUpdateEnum.enmInsert Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 '--for INSERT Operation
                 GetRecord(0, 0)
 
@@ -355,16 +355,16 @@ Public Class bFDPnlIntWaive
                 IsAuthorised = 1
                 Supervisor = pnSpr
 
-                If pntPassReject = TransactionPassRejectEnum.enmPass Then
+                If pntPassReject = TransactionPassRejectEnum.Pass Then
 
                     Status = 1
-                    If InsertUpdateRecord(DataUpdateEnum.enmUpdate) = True Then
+                    If InsertUpdateRecord(DataUpdateEnum.Update) = True Then
                         PassReject = True
                     End If
-                ElseIf pntPassReject = TransactionPassRejectEnum.enmReject Then
+                ElseIf pntPassReject = TransactionPassRejectEnum.Reject Then
 
                     Status = 9
-                    If InsertUpdateRecord(DataUpdateEnum.enmUpdate) = True Then
+                    If InsertUpdateRecord(DataUpdateEnum.Update) = True Then
                         PassReject = True
                     End If
                 End If

@@ -420,12 +420,12 @@ Public Class bFDReprint
             ' on no row having Auto 0. A returned row would be copied into the properties by
             ' FillProperties and overwrite what the caller set. Rows(0) would then be that row,
             ' not the one added below.
-            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.NewRecord Then
+            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecordByAuto(0)
             End If
 
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.NewRecord Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain.Rows.Add(rsMain.NewRow)
             Else
                 ' For an update, RecordChanges must run before FillRs. It compares the row as
@@ -444,7 +444,7 @@ Public Class bFDReprint
             ' Only a successful insert writes the new-request history. A request created with
             ' IsAuthorised 1 passes the operator twice and a flag of 1. Otherwise the operator, 0
             ' and 0 are passed.
-            If InsertUpdateRecord AndAlso UpdateMode = Enums.EnumClass.DataUpdateEnum.NewRecord Then
+            If InsertUpdateRecord AndAlso UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 If IsAuthorised = 1 Then
                     ADDChangeHistory(gBranchCode(Me.Acno), "FDREPRINT", "AUTO", Auto_Renamed, "New FD Reprint Request For A/c :" & Me.Acno, Me.Acno, Me.DepositNo, Operator_Renamed, Operator_Renamed, 1, CorrNode, Auto_Renamed)
                 Else
@@ -523,7 +523,7 @@ Public Class bFDReprint
 
                     ' The save takes the update path, so RecordChanges logs the Status change.
                     ' Supervisor and IsAuthorised are not among the fields it compares.
-                    If InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.UpdateRecord) Then
+                    If InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update) Then
                         ' The fifth argument is 1 for a pass; the reject branch passes 0.
                         UpdateChangeHistory(
                                           gBranchCode(Me.Acno), "FDREPRINT", Me.Acno, pnSpr, 1, 0, pnAuto, 0)
@@ -531,7 +531,7 @@ Public Class bFDReprint
                     End If
                 ElseIf pntPassReject = Enums.EnumClass.TransactionPassRejectEnum.Reject Then
                     Me.Status = 9
-                    If InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.UpdateRecord) Then
+                    If InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update) Then
                         UpdateChangeHistory(
                                          gBranchCode(Me.Acno), "FDREPRINT", Me.Acno, pnSpr, 0, 0, pnAuto, 0)
                         PassReject = True

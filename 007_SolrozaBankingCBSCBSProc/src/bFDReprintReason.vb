@@ -151,7 +151,7 @@ Partial Public Class bFDReprintReason
 
             ' FillRs writes only the first row, so an insert relies on the appended row being the
             ' only row in rsMain. An update relies on GetRecord having loaded that row.
-            If UpdateMode = DataUpdateEnum.enmInsert Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 rsMain.Rows.Add(rsMain.NewRow)
             End If
 
@@ -186,13 +186,13 @@ Partial Public Class bFDReprintReason
 
             ' Any decision other than pass or reject saves nothing and returns False, though
             ' IsAuthorised and Supervisor have already been changed in memory.
-            If pntPassReject = TransactionPassRejectEnum.enmPass Then
+            If pntPassReject = TransactionPassRejectEnum.Pass Then
                 Status = 1
-                If Not InsertUpdateRecord(DataUpdateEnum.enmUpdate) Then GoTo err_Renamed
+                If Not InsertUpdateRecord(DataUpdateEnum.Update) Then GoTo err_Renamed
                 PassReject = True
-            ElseIf pntPassReject = TransactionPassRejectEnum.enmReject Then
+            ElseIf pntPassReject = TransactionPassRejectEnum.Reject Then
                 Status = 9
-                If InsertUpdateRecord(DataUpdateEnum.enmUpdate) Then
+                If InsertUpdateRecord(DataUpdateEnum.Update) Then
                     PassReject = True
                 Else
                     GoTo err_Renamed

@@ -246,12 +246,12 @@ Public Class bFDStock
 
             ' On insert, rsMain is replaced by the table loaded for key 0. The new row below is
             ' built from that table's columns.
-            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.dINSERT Then
+            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 Call GetRecord(0)
             End If
 
-            If UpdateMode = EnumClass.DataUpdateEnum.dINSERT Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' Only an insert stamps the entry date. An edit keeps the date that was loaded.
                 EntryDate = FetchWorkingDate()
                 ' FillRs fills Rows(0), so this new row is the one written only when the key-0
@@ -460,12 +460,12 @@ Public Class bFDStock
                 Supervisor = pSpr
                 Authorised = 1
 
-                If (pPassRej = EnumClass.TransactionPassRejectEnum.dRejected) Then
+                If (pPassRej = EnumClass.TransactionPassRejectEnum.Reject) Then
                     Status = 9
                 End If
 
                 ' Edit mode reuses the row GetRecord just loaded, so FillRs overwrites that row.
-                Return Me.InsertUpdateRecord(EnumClass.DataUpdateEnum.dEDIT)
+                Return Me.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
             End If
         Catch exc As Exception
             Throw VSTLError(exc, "PassReject", g_modName)

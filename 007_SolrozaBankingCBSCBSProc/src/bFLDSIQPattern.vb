@@ -389,7 +389,7 @@ Public Class bFlDSIQPattern
             objSave = New dFLDSIQRatePattern
             vOpMode = gWorkingDateOfHO()
 
-            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.OnlyInsertUpdate Then
+            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.InsertUpdate Then
 
                 If Not blnIsFromPassReject Then
                     If IsValidFLDSIQType(Me.FLDSIQType) = True Then
@@ -429,7 +429,7 @@ Public Class bFlDSIQPattern
 
             ' Only new entries get this creation line in the history. Updates are logged field by
             ' field through RecordChanges.
-            If UpdateMode = EnumClass.DataUpdateEnum.OnlyInsertUpdate Then
+            If UpdateMode = EnumClass.DataUpdateEnum.InsertUpdate Then
                 AddChangeHistory(9999, "FLDSIQRatePattern", "FLDSIQType", CStr(Me.FLDSIQType), "New FLDSIQType and date " & CStr(Me.FLDSIQType) & "-" & Me.StartingDate, Me.FLDSIQType, , Me.Operator_Renamed, , , CorrectedNode, Me.FLDSIQType, , Me.StartingDate)
             End If
 

@@ -392,7 +392,7 @@ Public Class bFPData
                     Exit Function
                 End If
 
-                If intPassReject = Enums.EnumClass.TransactionPassRejectEnum.Pass_Authorise Then
+                If intPassReject = Enums.EnumClass.TransactionPassRejectEnum.Pass Then
                     ' This applies to passing only. A reject by the same person who entered the
                     ' batch is not blocked here.
                     If intEntryEmployeeId = pSpr Then

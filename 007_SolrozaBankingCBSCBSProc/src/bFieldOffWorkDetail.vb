@@ -234,7 +234,7 @@ Partial Public Class bFieldOffWorkDetail
         Try
             Dim objData As New dFieldOffWorkDetail
             If rsMain Is Nothing Then rsMain = New DataTable
-            If UpdateMode = DataUpdateEnum.Insert_Data Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' Id 0 is loaded to give rsMain its columns for NewRow. The new row is row 0 only
                 ' when id 0 finds nothing, and in that case message becomes "Record Not Found".
                 GetRecord(0)

@@ -96,7 +96,7 @@ Public Class bFileMaster
             ' An insert first loads the table for the current Code. FillRs fills Rows(0), so the
             ' added row is the one written only when no row exists for that code. An edit uses
             ' whatever the last GetRecord loaded.
-            If UpdateMode = EnumClass.DataUpdateEnum.dINSERT Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 Call GetRecord(Code)
                 ldr = rsMain.NewRow
                 rsMain.Rows.Add(ldr)

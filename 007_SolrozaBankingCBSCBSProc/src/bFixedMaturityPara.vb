@@ -410,17 +410,17 @@ Public Class bFixedMaturityPara
             Dim lReturn As Boolean
             If rsMain.Rows.Count <> 0 Then
                 dr = rsMain.Rows(0)
-                saveMode = EnumClass.DataUpdateEnum.updateRs
+                saveMode = EnumClass.DataUpdateEnum.Update
             Else
                 ' When no row exists, a blank row is added so that FillRs always has a Rows(0)
                 ' to write into.
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)
-                saveMode = EnumClass.DataUpdateEnum.newRow
+                saveMode = EnumClass.DataUpdateEnum.Insert
             End If
             ' This must run before FillRs. FillRs overwrites the row's values with the
             ' properties, and after that there would be no old value left to compare against.
-            If saveMode = EnumClass.DataUpdateEnum.updateRs Then RecordChanges()
+            If saveMode = EnumClass.DataUpdateEnum.Update Then RecordChanges()
             FillRs()
             ' The whole table is passed to the data layer, which holds either the reloaded row
             ' or the new one added above.
@@ -433,7 +433,7 @@ Public Class bFixedMaturityPara
 
             ' A new account type gets a single history entry in place of per-field changes.
             ' The currency code stays 0 if bCurrency finds no record.
-            If saveMode = EnumClass.DataUpdateEnum.newRow Then
+            If saveMode = EnumClass.DataUpdateEnum.Insert Then
                 Dim crnBussObj As New bCurrency
                 Dim currencyCode As Integer
                 If crnBussObj.GetRecord(CurrenyCode) Then currencyCode = crnBussObj.NumCode

@@ -291,7 +291,7 @@ Public Class bFlexiActivate
                 With objAccounts
                     .TDLinkProcess = 1
 
-                    .InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                    .InsertUpdateRecord(DataUpdateEnum.Update)
                 End With
             End If
 
@@ -356,10 +356,10 @@ Public Class bFlexiActivate
                 '   Record addition/Update to database
                 '***************************************************************************************************
                 If lNewRecord = 1 Then
-                    .InsertUpdateRecord(DataUpdateEnum.NewDataUpdate)
+                    .InsertUpdateRecord(DataUpdateEnum.Insert)
                     ADDChangeHistory(BranchCode, "TDLINK", "ACNO", Acno, "New TD Link For A/c :" & Acno, Acno, 0, FlexiOperator, 0, 0, 0, Acno, 0, Nothing, Nothing, 0)
                 Else
-                    .InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                    .InsertUpdateRecord(DataUpdateEnum.Update)
                 End If
             End With
             Exit Function
@@ -436,7 +436,7 @@ Public Class bFlexiActivate
             '***************************************************************************************************
             '       Record addition to database
             '***************************************************************************************************
-            objAcTypeBr.InsertUpdateRecord(DataUpdateEnum.UpdateData)
+            objAcTypeBr.InsertUpdateRecord(DataUpdateEnum.Update)
 
             Exit Function
         Catch ex As Exception
@@ -516,7 +516,7 @@ Public Class bFlexiActivate
                 ' DeActivateFlexi.
                 IsFlexiAuthorised = 1
                 FlexiSupervisor = pnSpr
-                If pntPassReject = TransactionPassRejectEnum.PassCode Then
+                If pntPassReject = TransactionPassRejectEnum.Pass Then
 
                     ' Activate 1 is an activation request and 2 a deactivation request. Any other
                     ' value on a pass returns False without saving.
@@ -541,7 +541,7 @@ Public Class bFlexiActivate
 
                         End If
                     End If
-                ElseIf pntPassReject = TransactionPassRejectEnum.RejectCode Then
+                ElseIf pntPassReject = TransactionPassRejectEnum.Reject Then
                     If Activate = 1 Then
                         ' Status 9 marks a rejected activation, and IsAcNoAlreadyActive treats it
                         ' as not active.
@@ -693,7 +693,7 @@ Public Class bFlexiActivate
                             ' NetPayable comes from the deposit loaded by the GetRecord call
                             ' above, since objAccount is objDaily.Accounts.
                             objDaily.Amount = objAccount.DepositMaster.NetPayable
-                            lConS = objDaily.InsertUpdateRecord(DataUpdateEnum.NewDataUpdate)
+                            lConS = objDaily.InsertUpdateRecord(DataUpdateEnum.Insert)
                             lConS = objDaily.SaveDepositTransaction()
                             ' Overwrites this object's Acno with the main account number. Acno is
                             ' Double here, while mainAcNo is Long.
@@ -717,7 +717,7 @@ Public Class bFlexiActivate
                                 .Supervisor = mvarUserId
                                 .AuthorisationNode = mvarNodeID
                                 .TrnProcessType = TransProcessEnum.SystemGenerated
-                                lConS = .InsertUpdateRecord(DataUpdateEnum.NewDataUpdate)
+                                lConS = .InsertUpdateRecord(DataUpdateEnum.Insert)
                             End With
 
                         End If

@@ -1,4 +1,4 @@
-Imports Solroza.Banking.CBS.CBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports Solroza.Banking.CBS.CBSData
 Imports System.Math
 Imports Solroza.Banking.CBS

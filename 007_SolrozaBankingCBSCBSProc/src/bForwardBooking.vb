@@ -1014,7 +1014,7 @@ Public Class bForwardBooking
             objBsnsCmn = New BusinessCommon
 
             If rsMain Is Nothing Then rsMain = New DataTable
-            If UpdateMode = DataUpdateEnum.InsertMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 'Global working date hence defined in bcommon
                 WorkingDate = Me.FetchWorkingDate(Me.BranchCode)
                 ' Without a working date there is no TrnDate for the booking, so the insert stops
@@ -1059,7 +1059,7 @@ Public Class bForwardBooking
             ' Auto is read back and split credits are inserted only on a plain insert. Pass and
             ' reject updates never touch the credit rows.
             If blnPass = False And blnReject = False Then
-                If UpdateMode = DataUpdateEnum.InsertMode Then
+                If UpdateMode = DataUpdateEnum.Insert Then
                     If InsertUpdateRecord Then
                         Me.Auto_Renamed = rsMain.Rows(0).Item("Auto")
                         ' Split credits are inserted after the parent row so that each one can
@@ -1461,7 +1461,7 @@ Public Class bForwardBooking
                     End If
 
                     Select Case .BaseType
-                        Case BaseTypesEnum.Deposit, BaseTypesEnum.Loan, BaseTypesEnum.GL, BaseTypesEnum.Subsidiary
+                        Case BaseTypeEnum.Deposit, BaseTypeEnum.Loan, BaseTypeEnum.GL, BaseTypeEnum.Subsidiary
                             lgOption = New dBankParameters().IsDormantOprationNotAllowed()
                             ' The dormant rule comes from bank parameters. Option 0 allows both
                             ' kinds of dormant account, and any positive option refuses inactive
@@ -1483,22 +1483,22 @@ Public Class bForwardBooking
                     End Select
                     ' Non-customer accounts are accepted only from the non-customer voucher
                     ' module. Subsidiary and bank customer accounts are always refused.
-                    If .BaseType = BaseTypesEnum.General Then 'Non Customer
+                    If .BaseType = BaseTypeEnum.General Then 'Non Customer
                         If Me.VoucherTakenFrom <> ModuleTypesEnum.NonCustomerVoucher Then
                             ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0677") & "|" 'Non-Customer transactions is not allowed w.r.t voucherizaion module.
                             IsValidAccount = False
                             Exit Function
                         End If
-                    ElseIf .BaseType = BaseTypesEnum.Subsidiary Then
+                    ElseIf .BaseType = BaseTypeEnum.Subsidiary Then
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0678") & "|"
                         IsValidAccount = False
                         Exit Function
-                    ElseIf .BaseType = BaseTypesEnum.BankCustomer Then
+                    ElseIf .BaseType = BaseTypeEnum.BankCustomer Then
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0679") & "|" 'Bank customer trasactions not allowed.
                         IsValidAccount = False
                         Exit Function
                     End If
-                    If .BaseType = BaseTypesEnum.Loan Or .BaseType = BaseTypesEnum.Deposit Or .BaseType = BaseTypesEnum.GL Then
+                    If .BaseType = BaseTypeEnum.Loan Or .BaseType = BaseTypeEnum.Deposit Or .BaseType = BaseTypeEnum.GL Then
                         ' Validation changes VoucherType for loan, deposit and GL accounts.
                         ' isValidGeneral has already checked the voucher type by then. Because
                         ' GetRecord validates after loading, the loaded VoucherType is replaced
@@ -1568,7 +1568,7 @@ Public Class bForwardBooking
                     ' this method.
                     objTrnCrMultiple.TrnDate = Me.WorkingDate
                     If objTrnCrMultiple.IsValid() Then
-                        If Not .Item(i).InsertUpdateRecord(DataUpdateEnum.InsertMode) Then
+                        If Not .Item(i).InsertUpdateRecord(DataUpdateEnum.Insert) Then
                             ErrorStr = ErrorStr & "TrnFwdClgMultipleCredit insertion failed" & "|"
                             AddMultipleCrTrns = False
                             Exit Function
@@ -1641,9 +1641,9 @@ Public Class bForwardBooking
                 Me.Supervisor = CurUserID
                 Me.AuthorisationNode = BrCode
                 blnSamePassingUsr = False
-                If OptionForAutho = TransactionPassRejectEnum.PassMode Then
+                If OptionForAutho = TransactionPassRejectEnum.Pass Then
                     PassTrnGlobally = PassTrn(BranchID, RecordNum, UserID)
-                ElseIf OptionForAutho = TransactionPassRejectEnum.RejectMode Then
+                ElseIf OptionForAutho = TransactionPassRejectEnum.Reject Then
                     PassTrnGlobally = RejectTrn(BranchID, RecordNum, UserID)
                 End If
                 If Not PassTrnGlobally Then
@@ -1651,11 +1651,11 @@ Public Class bForwardBooking
                     strEventMsg = ErrorStr & String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0680"), RecordNum) & "|"  'In forward bookig trn.Fail to Pass Trn.at Branch 
                     RaiseEvent PostCreditEvent(strEventMsg)
                 End If
-                If OptionForAutho = TransactionPassRejectEnum.RejectMode And PassTrnGlobally Then
+                If OptionForAutho = TransactionPassRejectEnum.Reject And PassTrnGlobally Then
                     strEventMsg = ErrorStr & String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0681"), RecordNum)  'In Bookng trn.Reject successfully at Branch 
                     RaiseEvent PostCreditEvent(strEventMsg)
                 End If
-                If PassTrnGlobally And OptionForAutho = TransactionPassRejectEnum.PassMode Then
+                If PassTrnGlobally And OptionForAutho = TransactionPassRejectEnum.Pass Then
                     strEventMsg = ErrorStr & String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0682"), RecordNum)  'In Bokking trn.Pass Trn.Successfully at Branch 
                     RaiseEvent PostCreditEvent(strEventMsg)
                 End If
@@ -1694,7 +1694,7 @@ Public Class bForwardBooking
                     blnSamePassingUsr = True
                     ErrorStr = String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0683"), Me.Auto_Renamed)  'Vch. no.  is passed by same operator. Pass not possible.
                 Else
-                    If InsertUpdateRecord(DataUpdateEnum.UpdateMode) = True Then
+                    If InsertUpdateRecord(DataUpdateEnum.Update) = True Then
                         PassTrn = True
                         ' On success the flags are left as they are, so blnPass stays True on this
                         ' instance until the next PassTrn or RejectTrn resets it. Any further
@@ -1729,7 +1729,7 @@ Public Class bForwardBooking
             If GetRecord(RecordNo, TranDate, BranchID) Then
                 Me.CorrectionAuthoriser = RUserID
                 Me.CorrectionNode = BrCode
-                If InsertUpdateRecord(DataUpdateEnum.UpdateMode) Then
+                If InsertUpdateRecord(DataUpdateEnum.Update) Then
                     RejectTrn = True
                     Exit Function
                 End If
@@ -1814,12 +1814,12 @@ Public Class bForwardBooking
                     .AuthorisationNode = Me.AuthorisationNode
                     .AuthorisationTime = Now
 
-                    MergeIntoBookingClg = .InsertUpdateRecord(DataUpdateEnum.InsertMode)
+                    MergeIntoBookingClg = .InsertUpdateRecord(DataUpdateEnum.Insert)
                     If MergeIntoBookingClg Then
                         ' The booking is marked Merged only after the clearing insert returns
                         ' True, so a failed clearing insert leaves MergeStatus unchanged.
                         Me.MergeStatus = ForwardBookingMergeStatus.Merged
-                        MergeIntoBookingClg = Me.InsertUpdateRecord(DataUpdateEnum.UpdateMode)
+                        MergeIntoBookingClg = Me.InsertUpdateRecord(DataUpdateEnum.Update)
                     End If
                 Else
                     MergeIntoBookingClg = False

@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 
 Imports iCBSData.CBSDAL
-Imports CBSEnums.Enums
+Imports Solroza.Banking.CBS.Enums
 
 Imports Solroza.Banking.CBS.Enums
 
@@ -265,20 +265,20 @@ Public Class bFriTransMaster
         Dim objDB As Solroza.Banking.CBS.CBSData.dFriTransMaster
         Try
             objDB = New Solroza.Banking.CBS.CBSData.dFriTransMaster
-            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.NewDataMode Then
+            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 Call GetRecord(0)
                 ' The key is assigned after GetRecord(0), because FillProperties inside GetRecord
                 ' may overwrite Auto_Renamed.
                 Auto_Renamed = GetNextSrNo()
             End If
-            If UpdateMode = EnumClass.DataUpdateEnum.NewDataMode Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 Dim r As DataRow
                 r = rsMain.NewRow()
                 rsMain.Rows.Add(r)
             End If
 
-            If UpdateMode = EnumClass.DataUpdateEnum.EditMode Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Update Then
                 ' This must run before FillRs, because it compares the old values still in rsMain
                 ' with the properties. After FillRs the two would always match and no history
                 ' would be logged.
@@ -289,7 +289,7 @@ Public Class bFriTransMaster
             ' This reloads the properties from the row as saved, so they match the stored form.
             FillProperties()
 
-            If UpdateMode = EnumClass.DataUpdateEnum.NewDataMode Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' When no branch is given, history is filed under 9999. The same default is
                 ' applied in DeleteRecord and RecordChanges.
                 If CorrectedBranchCode = 0 Then CorrectedBranchCode = 9999

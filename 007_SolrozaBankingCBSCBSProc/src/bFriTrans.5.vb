@@ -193,7 +193,7 @@ NextData:
 							.CrDr = Enums.EnumClass.TransactionNatureEnum.Credit
 							.Particulars = "IBIT Cr HO Entry For Originating Branch"
 						End If
-						If .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.InsUpdtLedAc) Then
+						If .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.InsertUpdate) Then
 							.AcNo = rsData.Item("OAcno")
 							.CrDr = Enums.EnumClass.TransactionNatureEnum.Credit
 							.Particulars = "IBIT Originating Branch Entry"
@@ -202,7 +202,7 @@ NextData:
 							End If
 							' Each leg is posted only if the previous one succeeded. Flag ends up
 							' True only when all four legs went in.
-							If .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.InsUpdtLedAc) Then
+							If .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.InsertUpdate) Then
 								.AcNo = AcResp
 								.CrDr = Enums.EnumClass.TransactionNatureEnum.Debit
 								.BranchCode = rsData.Item("RespBrCode")
@@ -210,7 +210,7 @@ NextData:
 								If rsData.Item("CRDR") < 4 Then
 									.CrDr = Enums.EnumClass.TransactionNatureEnum.Credit
 								End If
-								If .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.InsUpdtLedAc) Then
+								If .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.InsertUpdate) Then
 									.AcNo = AcHO
 									.CrDr = Enums.EnumClass.TransactionNatureEnum.Credit
 									.BranchCode = rsData.Item("RespBrCode")
@@ -219,7 +219,7 @@ NextData:
 										.CrDr = Enums.EnumClass.TransactionNatureEnum.Debit
 										.Particulars = "IBIT Dr HO Entry For Responding Branch"
 									End If
-									Flag = .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.InsUpdtLedAc)
+									Flag = .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.InsertUpdate)
 								End If
 							End If
 						End If
@@ -291,7 +291,7 @@ NextData:
 						.Authorised = 1
 						.TrnProcessType = Enums.EnumClass.TransProcessEnum.InterBranch
 						.Particulars = "Cancel Square OFF Entry"
-						If .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.InsUpdtLedAc) Then
+						If .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.InsertUpdate) Then
 							.BranchCode = rsData.Item("RemBrCode")
 							.AcNo = AcResp
 							.TrnType = 3
@@ -330,7 +330,7 @@ NextData:
 									.OrgTrnDate = rsData.Item("TrnDate")
 								End With
 							End If
-							.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.InsUpdtLedAc)
+							.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.InsertUpdate)
 							' Clearing these references keeps the next row's first leg from
 							' carrying this row's cancel reference.
 							.PointerTrans = Nothing

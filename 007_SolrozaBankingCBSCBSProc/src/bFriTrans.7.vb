@@ -257,7 +257,7 @@ Partial Public Class bFriTrans
                     .TerminalID = mvarEntryNode
                     .OprRunDate = mvarEntryTime
                     .OprUserId = mvarOperator
-                    .InsertUpdateRecord(EnumClass.DataUpdateEnum.InsertDB)
+                    .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                 End With
             Next
             objdSTaxApplyLog = Nothing

@@ -230,7 +230,7 @@ Public Class bFrozenLimit
             dFrozenLimit = New dFrozenLimit
             ' For a new record, GetRecord(0) is used to get the table columns so the added row has
             ' the right layout. A row is then added only if that call loaded none.
-            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.NEW_RECORD Then
+            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord(0)
                 ' A new entry is dated with the working date of its own branch, so BranchCode must
@@ -276,20 +276,20 @@ Public Class bFrozenLimit
                 dtDate = FetchWorkingDate(BranchCode)
                 ' Pass leaves Status as it is. Reject also sets Status 9, the same value
                 ' IsValidMain treats as closed for a limit.
-                If intPassRej = Enums.EnumClass.TransactionPassRejectEnum.PASS_TRANSACTION Then
+                If intPassRej = Enums.EnumClass.TransactionPassRejectEnum.Pass Then
 
                     blnPass = True
                     Supervisor = iSpr
                     Authorised = 1
                     AuthoDate = dtDate
-                ElseIf intPassRej = Enums.EnumClass.TransactionPassRejectEnum.REJECT_TRANSACTION Then
+                ElseIf intPassRej = Enums.EnumClass.TransactionPassRejectEnum.Reject Then
                     blnReject = True
                     Supervisor = iSpr
                     Authorised = 1
                     Status = 9
                     AuthoDate = dtDate
                 End If
-                blnSuccess = InsertUpdateRecord(DataUpdateEnum.UPDATE_RECORD)
+                blnSuccess = InsertUpdateRecord(DataUpdateEnum.Update)
             End If
             PassReject = blnSuccess
         Catch ex As Exception
@@ -354,19 +354,19 @@ Public Class bFrozenLimit
             If blnSuccess = True Then
                 Dim dtDate As Object
                 dtDate = FetchWorkingDate(BranchCode)
-                If intPassReject = TransactionPassRejectEnum.PASS_TRANSACTION Then
+                If intPassReject = TransactionPassRejectEnum.Pass Then
 
                     blnPass = True
                     Authorised = 1
                     Supervisor = iSpr
                     AuthoDate = dtDate
-                ElseIf intPassReject = TransactionPassRejectEnum.REJECT_TRANSACTION Then
+                ElseIf intPassReject = TransactionPassRejectEnum.Reject Then
                     blnReject = True
                     Authorised = 1
                     Status = 0
 
                 End If
-                blnSuccess = InsertUpdateRecord(DataUpdateEnum.UPDATE_RECORD)
+                blnSuccess = InsertUpdateRecord(DataUpdateEnum.Update)
                 PassRejectForCancel = blnSuccess
             End If
 

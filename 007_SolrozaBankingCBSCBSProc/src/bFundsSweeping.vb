@@ -246,7 +246,7 @@ Public Class bFundsSweeping
             ' For a new record, GetRecord(0) replaces rsMain with the data layer's result for key
             ' 0, and a blank row is added to that table. FillRs then writes into Rows(0), so the
             ' returned table must carry every column FillRs sets.
-            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.dAdd Then
+            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord(0)
                 rsMain.Rows.Add(rsMain.NewRow())
@@ -396,7 +396,7 @@ Public Class bFundsSweeping
                     ErrorStr = ErrorStr & objAcnt.ErrorStr & "|"
                     Return False
                 End If
-                If (objAcnt.BaseType = Enums.BaseType.Loans) Or (objAcnt.BaseType = Enums.BaseType.Passbook) Or (objAcnt.BaseType = Enums.BaseType.ODSecured) Then
+                If (objAcnt.BaseType = Enums.EnumClass.BaseType.Loans) Or (objAcnt.BaseType = Enums.EnumClass.BaseType.Passbook) Or (objAcnt.BaseType = Enums.EnumClass.BaseType.ODSecured) Then
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0700") & "|"
                     Return False
                 End If
@@ -428,7 +428,7 @@ Public Class bFundsSweeping
                     Return False
                 End If
                 'Destination AC for transfer cannot be Loan, OD Secured or Passbook
-                If (objAcnt.BaseType = Enums.BaseType.Loans) Or (objAcnt.BaseType = Enums.BaseType.Passbook) Or (objAcnt.BaseType = Enums.BaseType.ODSecured) Then
+                If (objAcnt.BaseType = Enums.EnumClass.BaseType.Loans) Or (objAcnt.BaseType = Enums.EnumClass.BaseType.Passbook) Or (objAcnt.BaseType = Enums.EnumClass.BaseType.ODSecured) Then
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0702") & "|"
                     Return False
                 End If

@@ -251,7 +251,7 @@ Public Class bFxPolicyParameter
         Try
             Dim dbFxPolicyParameter As New Solroza.Banking.CBS.CBSData.dFxPolicyParameter
             Dim retval As Boolean
-            If UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.EnumEditMode Then
+            If UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.Update Then
                 'this code is written to store the new value in Operator With Operator Code
                 'When Editing, table(dFxPolicyParameter) returns nothing.So Don't change "If" to "If not"
                 'This logic can be verified in Private Sub RecordChanges()

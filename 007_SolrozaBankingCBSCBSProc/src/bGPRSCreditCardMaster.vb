@@ -294,12 +294,12 @@ Public Class bGPRSCreditCardMaster
             lobjGPRSMaster = New dGPRSCreditCardMaster
             ' GetRecord(0) gives rsMain its columns so NewRow can build a matching row; in add
             ' mode this replaces any card loaded earlier.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Add_mode Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 Call GetRecord(0)
             End If
             ' FillRs always writes Rows(0), so in add mode the new row is only the one written
             ' when the table fetched for 0 has no rows.
-            If UpdateMode = DataUpdateEnum.Add_mode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 lRow = rsMain.NewRow
                 rsMain.Rows.Add(lRow)
             Else

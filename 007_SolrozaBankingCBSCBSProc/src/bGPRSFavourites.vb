@@ -142,12 +142,12 @@ Public Class bGPRSFavourites
         Try
             dtTrn = New dGPRSFavourites
             Dim rswork As DataRow
-            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.AddNew Then
+            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' Reloads rsMain for key 0 before a new row is added, so the row gets the table's
                 ' columns.
                 Call GetRecord(0)
             End If
-            If UpdateMode = EnumClass.DataUpdateEnum.AddNew Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 rswork = rsMain.NewRow
                 rsMain.Rows.Add(rswork)
             Else

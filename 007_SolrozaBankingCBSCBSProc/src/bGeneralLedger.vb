@@ -125,7 +125,7 @@ Public Class bGeneralLedger
 
             ' Outside add mode FillRs overwrites the first row already loaded, so GetRecord must
             ' have found a record before this call.
-            If UpdateMode = EnumClass.DataUpdateEnum.cdAddMode Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 rsMain.Rows.Add(rsMain.NewRow())
             End If
             Call FillRs()

@@ -88,11 +88,11 @@ Public Class bGoldRate
             objGoldRate = New dGoldRate
             ' Insert mode reloads the table for EffectiveDate so it has the stored columns before
             ' a row is added.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.insertDataMode Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord((EffectiveDate), Nothing)
             End If
-            If UpdateMode = DataUpdateEnum.insertDataMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 rsMain.Rows.Add(rsMain.NewRow())
             End If
             FillRs()

@@ -256,11 +256,11 @@ Public Class bGoldSecurity
             ' On insert, rsMain is reloaded through GetRecord with limit 0, so FillRs has a
             ' table of the expected shape to write into. If that lookup finds a row, GetRecord
             ' also overwrites the properties from it.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.duInsert Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord(Acno, 0)
             End If
-            If UpdateMode = DataUpdateEnum.duInsert Then rsMain.Rows.Add(rsMain)
+            If UpdateMode = DataUpdateEnum.Insert Then rsMain.Rows.Add(rsMain)
             ' FillRs writes into Rows(0). On update, rsMain must still hold the row from an
             ' earlier GetRecord, otherwise this throws.
             Call FillRs()

@@ -200,13 +200,13 @@ Public Class bGovernmentHead : Inherits BusinessCommon
                 GetRecord(Code, Nothing)
             End If
 
-            If UpdateMode = DataUpdateEnum.enuInsert Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 Dim udtMain As DataRow
                 udtMain = rsMain.NewRow
                 rsMain.Rows.Add(udtMain)
             End If
 
-            If UpdateMode = DataUpdateEnum.enuUpdate Then
+            If UpdateMode = DataUpdateEnum.Update Then
 
                 ' This must run before FillRs. Until FillRs copies the properties into rsMain, the
                 ' row still holds the stored values, so each changed field can be compared old
@@ -218,7 +218,7 @@ Public Class bGovernmentHead : Inherits BusinessCommon
             ' The properties are read back from the saved row, so the Code written to the history
             ' below comes from rsMain rather than from the caller's value.
             Call FillProperties()
-            If UpdateMode = DataUpdateEnum.enuInsert Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' A zero branch code becomes 9999 before any history is written. RecordChanges
                 ' applies the same default, so inserts and updates are filed under the same
                 ' branch.

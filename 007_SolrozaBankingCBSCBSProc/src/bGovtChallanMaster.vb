@@ -147,10 +147,10 @@ Public Class bGovtChallanMaster
                 rsMain = New DataTable
                 GetRecord(0)
             End If
-            If UpdateMode = EnumClass.DataUpdateEnum.schnew Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 rsMain.Rows.Add(rsMain.NewRow)
             End If
-            If UpdateMode = EnumClass.DataUpdateEnum.schedit Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Update Then
                 ' This must run before FillRs. Once FillRs copies the properties into row 0, the
                 ' old values are gone and no field would show a difference.
                 RecordChanges()
@@ -160,7 +160,7 @@ Public Class bGovtChallanMaster
             ' Reloads the properties from row 0 after the save, so the new-record history entry
             ' below uses the ChallanNo that row 0 holds at this point.
             FillProperties()
-            If UpdateMode = EnumClass.DataUpdateEnum.schnew Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' Zero means no branch was set, and 9999 is put in its place, the same way as in
                 ' RecordChanges.
                 If CorrectedBranchCode = 0 Then CorrectedBranchCode = 9999

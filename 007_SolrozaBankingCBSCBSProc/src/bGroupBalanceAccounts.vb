@@ -85,7 +85,7 @@ Public Class bGroupBalanceAccounts
         Dim NewRow As DataRow
         Try
             NewRow = rsMain.NewRow
-            If UpdateMode = DataUpdateEnum.UpdateMode_Add Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 NewRow("Acno") = IIf(Acno = 0, DBNull.Value, Acno)
                 NewRow("ApplyBy") = IIf(ApplyBy = "", DBNull.Value, ApplyBy)
                 NewRow("BranchCode") = IIf(BranchCode = 0, DBNull.Value, BranchCode)
@@ -132,7 +132,7 @@ Public Class bGroupBalanceAccounts
             dGroupBalanceAccounts = New dGroupBalanceAccounts
             ' In Add mode rsMain is always rebuilt, even if a record is already loaded. In Edit
             ' mode the row from the last GetRecord call is reused.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.UpdateMode_Add Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' Loads rsMain with the table's columns, which NewRow in FillRsGrpBal needs. If a
                 ' row exists for key 0, FillProperties copies it over the values the caller set.

@@ -346,7 +346,7 @@ Public Class bGuaranteeCtrl
                     ' screen.
                     Status = 1
                 End If
-                If UpdateMode = EnumClass.DataUpdateEnum.Update_Renamed Then
+                If UpdateMode = EnumClass.DataUpdateEnum.Update Then
                     ' Pass/reject saves skip the history and keep the status that PassReject
                     ' already put in the row.
                     If Not mvarIsForPassReject Then

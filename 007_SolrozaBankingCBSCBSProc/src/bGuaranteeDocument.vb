@@ -152,7 +152,7 @@ Public Class bGuaranteeDocument
 
             ' FillRs writes only the first row. When the table came back empty, the row added here
             ' is that first row.
-            If UpdateMode = EnumClass.DataUpdateEnum.INSERTDATA Then rsMain.Rows.Add(rsMain.NewRow)
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then rsMain.Rows.Add(rsMain.NewRow)
 
             FillRs()
 

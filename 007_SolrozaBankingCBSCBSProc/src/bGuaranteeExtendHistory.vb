@@ -277,14 +277,14 @@ Public Class bGuaranteeExtendHistory
             ' A fresh table is loaded for an insert, and also for an update when nothing was
             ' loaded before. GetRecord(0) fetches the table from the data layer by key 0, and its
             ' result is not checked.
-            If rsMain Is Nothing OrElse UpdateMode = EnumClass.DataUpdateEnum.INSERTDATA Then
+            If rsMain Is Nothing OrElse UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord(0)
             End If
 
             ' FillRs fills only the first row. On an insert into an empty table, that is the row
             ' added here.
-            If UpdateMode = EnumClass.DataUpdateEnum.INSERTDATA Then rsMain.Rows.Add(rsMain.NewRow)
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then rsMain.Rows.Add(rsMain.NewRow)
             FillRs()
             InsertUpdateRecord = oBusiness.InsertUpdateRecord(rsMain)
             oBusiness = Nothing

@@ -160,7 +160,7 @@ Partial Public Class bGuaranteeIssue
                         .AuthorisationTime = .EntryTime
                         .CurrencyCode = Me.pCurrencyCode
                         If (.IsValid) Then
-                            If (.InsertUpdateRecord(DataUpdateEnum.Add)) Then
+                            If (.InsertUpdateRecord(DataUpdateEnum.Insert)) Then
                                 ' The debit voucher reuses this object, so vScrollId ends up
                                 ' holding the later voucher's scroll.
                                 vScrollId = .ScrollID
@@ -199,7 +199,7 @@ Partial Public Class bGuaranteeIssue
                     .AuthorisationTime = .EntryTime
                     .CurrencyCode = Me.pCurrencyCode
                     If (.IsValid) Then
-                        If (.InsertUpdateRecord(DataUpdateEnum.Add)) Then
+                        If (.InsertUpdateRecord(DataUpdateEnum.Insert)) Then
                             vScrollId = .ScrollID
                             FlashMsg = FlashMsg & String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0744"), .AcNo, .Amount, .TrnAuto) & "|"
                         Else

@@ -3,7 +3,7 @@ Option Explicit On
 
 Imports System.Data.SqlClient
 Imports Microsoft.VisualBasic
-Imports iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports iCBSData.DataLayer
 Imports Solroza.Banking.CBS.Enums
 

@@ -36,7 +36,7 @@ Partial Public Class bGuaranteeIssue
                 GetRecord(0, 0, 0)
             End If
 
-            If UpdateMode = DataUpdateEnum.InsertMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 rsMain.Rows.Add(rsMain.NewRow)
             Else
                 ' An authorised guarantee that is expired gets its history stored before it is
@@ -65,7 +65,7 @@ Partial Public Class bGuaranteeIssue
 
                 ' The repayment schedule is written only on first insert of a deferred payment
                 ' guarantee; later updates leave it unchanged.
-                If GuaranteeType = eGuaranteeType.DeferredPaymentGuarantee AndAlso UpdateMode = DataUpdateEnum.InsertMode Then
+                If GuaranteeType = eGuaranteeType.DeferredPaymentGuarantee AndAlso UpdateMode = DataUpdateEnum.Insert Then
 
                     dRePaySchd = New dDPGRePaymentSchd
                     rsRePaySch = dRePaySchd.GetRecord(0, "", Nothing)
@@ -294,7 +294,7 @@ Skipvouchers:
                             objGntLimit.usedlimit = objGntLimit.usedlimit + Amount
                             objGntLimit.TotalGntIssued = objGntLimit.TotalGntIssued + 1
 
-                            If objGntLimit.InsertUpdateRecord(DataUpdateEnum.UpdateMode) Then
+                            If objGntLimit.InsertUpdateRecord(DataUpdateEnum.Update) Then
 
                                 Supervisor = pSupervisor
                                 Authorised = 1
@@ -302,7 +302,7 @@ Skipvouchers:
                                 ' Validation is bypassed here. usedlimit now already includes
                                 ' Amount, so the issue headroom check in IsValid would count
                                 ' this guarantee twice.
-                                If InsertUpdateRecord(DataUpdateEnum.UpdateMode, True) Then
+                                If InsertUpdateRecord(DataUpdateEnum.Update, True) Then
 
                                     blnStatus = True
                                     With objMarginChange
@@ -336,7 +336,7 @@ Skipvouchers:
 
                                         .EntryNode = pTerminalId
                                         .AuthoNode = pTerminalId
-                                        .InsertUpdateRecord(DataUpdateEnum.InsertMode)
+                                        .InsertUpdateRecord(DataUpdateEnum.Insert)
 
                                     End With
 
@@ -364,7 +364,7 @@ Skipvouchers:
                         Supervisor = pSupervisor
                         Authorised = 1
 
-                        If InsertUpdateRecord(DataUpdateEnum.UpdateMode, True) Then
+                        If InsertUpdateRecord(DataUpdateEnum.Update, True) Then
                             dPostOp = New dChangeHistory
                             If dPostOp.UpdateCorrectionBatchOfGuarantee(Supervisor, BranchCode, AcNo, GuaranteeNo) Then
                                 blnStatus = True
@@ -415,7 +415,7 @@ Exit_Function:
                     ' issue is no longer pending.
                     Authorised = 1
 
-                    If InsertUpdateRecord(DataUpdateEnum.UpdateMode, True) Then
+                    If InsertUpdateRecord(DataUpdateEnum.Update, True) Then
 
                         dGThead = New dDPGRePaymentSchd
                         Rst = dGThead.GetRecords(pAcno, pGuaranteeNo)
@@ -474,7 +474,7 @@ Exit_Function:
                     CancelSupervisor = pSupervisor
                     CancelAuthorised = 1
 
-                    If InsertUpdateRecord(DataUpdateEnum.UpdateMode) Then
+                    If InsertUpdateRecord(DataUpdateEnum.Update) Then
                         objGntLimit = New bGuaranteeLimit
                         If objGntLimit.GetRecord(AcNo, LimitNo, Nothing) Then
 
@@ -483,11 +483,11 @@ Exit_Function:
                             objGntLimit.usedlimit = objGntLimit.usedlimit - Amount
                             objGntLimit.TotalGntIssued = objGntLimit.TotalGntIssued - 1
 
-                            If objGntLimit.InsertUpdateRecord(DataUpdateEnum.UpdateMode) Then
+                            If objGntLimit.InsertUpdateRecord(DataUpdateEnum.Update) Then
                                 Supervisor = pSupervisor
                                 Authorised = 1
 
-                                If InsertUpdateRecord(DataUpdateEnum.UpdateMode, True) Then
+                                If InsertUpdateRecord(DataUpdateEnum.Update, True) Then
                                     PassCancel = True
                                 End If
 
@@ -512,7 +512,7 @@ Exit_Function:
 
                             objacct.Supervisor = Operator_Renamed
                             objacct.Status = AccountStatusEnum.Cancelled
-                            objacct.InsertUpdateRecord(DataUpdateEnum.UpdateMode)
+                            objacct.InsertUpdateRecord(DataUpdateEnum.Update)
                         End If
                     End If
                 End If
@@ -535,7 +535,7 @@ Exit_Function:
                 CancelSupervisor = pSupervisor
                 Status = eGuaranteeStatus.eIssue
                 CancelAuthorised = 1
-                InsertUpdateRecord(DataUpdateEnum.UpdateMode, True)
+                InsertUpdateRecord(DataUpdateEnum.Update, True)
                 Return True
             Else
                 ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0028")
@@ -563,7 +563,7 @@ Exit_Function:
                     RevokeAuthorised = 1
 
 
-                    If InsertUpdateRecord(DataUpdateEnum.UpdateMode) Then
+                    If InsertUpdateRecord(DataUpdateEnum.Update) Then
                         'Post Account Entries
                         If PostAcEntriesOnBGRevoke() Then
 
@@ -604,7 +604,7 @@ Exit_Function:
                 RevokeSupervisor = pSupervisor
                 Status = eGuaranteeStatus.eIssue
                 RevokeAuthorised = 1
-                InsertUpdateRecord(DataUpdateEnum.UpdateMode, True)
+                InsertUpdateRecord(DataUpdateEnum.Update, True)
                 Return True
             Else
                 ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0028")
@@ -645,18 +645,18 @@ InsertSuspenseAcEntries:
 
                     ' pAutoExpire is also passed as the bypass flag, so only auto-expiry saves
                     ' without validation here.
-                    If InsertUpdateRecord(DataUpdateEnum.UpdateMode, pAutoExpire) Then
+                    If InsertUpdateRecord(DataUpdateEnum.Update, pAutoExpire) Then
                         objGntLimit = New bGuaranteeLimit
                         If objGntLimit.GetRecord(AcNo, LimitNo, Nothing) Then
 
                             objGntLimit.usedlimit = objGntLimit.usedlimit - Amount
                             objGntLimit.TotalGntIssued = objGntLimit.TotalGntIssued - 1
-                            If objGntLimit.InsertUpdateRecord(DataUpdateEnum.UpdateMode) Then
+                            If objGntLimit.InsertUpdateRecord(DataUpdateEnum.Update) Then
 
                                 Supervisor = pSupervisor
                                 Authorised = 1
 
-                                If InsertUpdateRecord(DataUpdateEnum.UpdateMode, True) Then
+                                If InsertUpdateRecord(DataUpdateEnum.Update, True) Then
 
                                     PassRetire = True
                                 End If
@@ -683,7 +683,7 @@ InsertSuspenseAcEntries:
 
                             objacct.Supervisor = Operator_Renamed
                             objacct.Status = AccountStatusEnum.Cancelled
-                            objacct.InsertUpdateRecord(DataUpdateEnum.UpdateMode)
+                            objacct.InsertUpdateRecord(DataUpdateEnum.Update)
                         End If
                     End If
                 End If

@@ -11,7 +11,7 @@ Partial Public Class bGuaranteeIssue
                 Status = eGuaranteeStatus.Reject
                 ' A rejection is still marked as authorised; Status holds the outcome.
                 RetireAuthorised = 1
-                Me.InsertUpdateRecord(DataUpdateEnum.RecordAuthorisation, True)
+                Me.InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord, True)
                 Return True
             Else
                 ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0028")
@@ -36,7 +36,7 @@ Partial Public Class bGuaranteeIssue
                     Me.InvokeAuthorised = 1
                     ' Account entries are posted only after the authorisation record saves, so
                     ' a failed save posts nothing.
-                    If Me.InsertUpdateRecord(DataUpdateEnum.RecordAuthorisation, False) = True Then
+                    If Me.InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord, False) = True Then
                         ' The reversal runs only for this bank type, only when an amount was
                         ' set aside, and only after the entries post.
                         If PostAcEntriesOnBGInvoke() = True Then
@@ -67,7 +67,7 @@ Partial Public Class bGuaranteeIssue
                 Me.InvokeSupervisor = pSupervisor
                 Status = eGuaranteeStatus.Reject
                 InvokeAuthorised = 1
-                Me.InsertUpdateRecord(DataUpdateEnum.RecordAuthorisation, True)
+                Me.InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord, True)
                 Return True
             Else
                 ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0028")

@@ -89,7 +89,7 @@ Partial Public Class bGuaranteeIssue
                 .TransactionCode = .BranchCode
                 .CurrencyCode = Me.pCurrencyCode
                 If .IsValid() = True Then
-                    If .InsertUpdateRecord(EnumClass.DataUpdateEnum.Create) = True Then
+                    If .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert) = True Then
                         AssetVchRecNo = .TrnAuto
                         vScrollId = .ScrollID
                         ' Msg0744 is formatted with {0} account, {1} amount and {2} record
@@ -104,7 +104,7 @@ Partial Public Class bGuaranteeIssue
                         .TrnType = 28
                         .TrnProcessType = EnumClass.TransProcessEnum.tpBatchWise
                         .PrintImmediate = 0
-                        .InsertUpdateRecord(EnumClass.DataUpdateEnum.Create)
+                        .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                     Else
                         ErrorStr += iDailyTransactions.ErrorStr
                         PostAcEntriesOnBGInvoke = False
@@ -134,7 +134,7 @@ Partial Public Class bGuaranteeIssue
                 .PrintImmediate = 1
                 .CurrencyCode = Me.pCurrencyCode
                 If .IsValid() = True Then
-                    If .InsertUpdateRecord(EnumClass.DataUpdateEnum.Create) = True Then
+                    If .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert) = True Then
                         LiabilityVchRecNo = .TrnAuto
                         ' A failed insert here leaves the asset entry and customer voucher
                         ' already posted; this method does not reverse them.
@@ -233,7 +233,7 @@ Partial Public Class bGuaranteeIssue
                 .TransactionCode = .BranchCode
                 .CurrencyCode = Me.pCurrencyCode
                 If .IsValid() = True Then
-                    If .InsertUpdateRecord(EnumClass.DataUpdateEnum.Create) = True Then
+                    If .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert) = True Then
                         AssetVchRecNo = .TrnAuto
                         vScrollId = .ScrollID
                         FlashMsg += String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0744"), .AcNo, .Amount, .TrnAuto) & "|"
@@ -245,7 +245,7 @@ Partial Public Class bGuaranteeIssue
                         .TrnType = 28
                         .TrnProcessType = EnumClass.TransProcessEnum.tpBatchWise
                         .PrintImmediate = 0
-                        .InsertUpdateRecord(EnumClass.DataUpdateEnum.Create)
+                        .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                     Else
                         ErrorStr += iDailyTransactions.ErrorStr
                         PostAcEntriesOnBGRevoke = False
@@ -273,7 +273,7 @@ Partial Public Class bGuaranteeIssue
                 .PrintImmediate = 1
                 .CurrencyCode = Me.pCurrencyCode
                 If .IsValid() = True Then
-                    If .InsertUpdateRecord(EnumClass.DataUpdateEnum.Create) = True Then
+                    If .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert) = True Then
                         LiabilityVchRecNo = .TrnAuto
                         ' The liability scroll id replaces the asset one, as in the invoke
                         ' posting.

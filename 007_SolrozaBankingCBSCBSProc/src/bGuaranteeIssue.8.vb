@@ -96,7 +96,7 @@ Partial Public Class bGuaranteeIssue
                 .CurrencyCode = pCurrencyCode
                 If .IsValid Then
                     If pValidateOnly = False Then
-                        If .InsertUpdateRecord(DataUpdateEnum.ConIfNotExistsInsert) Then
+                        If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                             ' These record numbers are set only when a voucher is actually
                             ' inserted. vScrollId ends up holding the scroll of the last voucher
                             ' posted.
@@ -116,7 +116,7 @@ Partial Public Class bGuaranteeIssue
                             .TrnType = 28
                             .TrnProcessType = 5
                             .PrintImmediate = False
-                            .InsertUpdateRecord(DataUpdateEnum.ConIfNotExistsInsert)
+                            .InsertUpdateRecord(DataUpdateEnum.Insert)
                             '*****************************************************************
                         Else
                             ErrorStr = ErrorStr & oTxn.ErrorStr
@@ -155,7 +155,7 @@ Partial Public Class bGuaranteeIssue
                 .CurrencyCode = pCurrencyCode
                 If .IsValid Then
                     If pValidateOnly = False Then
-                        If .InsertUpdateRecord(DataUpdateEnum.ConIfNotExistsInsert) Then
+                        If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                             LiabilityVchRecNo = .TrnAuto
                             vScrollId = .ScrollID
                             FlashMsg = FlashMsg & String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0744"), .AcNo, .Amount, .TrnAuto) & "|"
@@ -200,7 +200,7 @@ Partial Public Class bGuaranteeIssue
                     .CurrencyCode = pCurrencyCode
                     If .IsValid Then
                         If pValidateOnly = False Then
-                            If .InsertUpdateRecord(DataUpdateEnum.ConIfNotExistsInsert) Then
+                            If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                 vScrollId = .ScrollID
                             Else
                                 ErrorStr = ErrorStr & oTxn.ErrorStr
@@ -235,7 +235,7 @@ Partial Public Class bGuaranteeIssue
                     .CurrencyCode = pCurrencyCode
                     If .IsValid Then
                         If pValidateOnly = False Then
-                            If .InsertUpdateRecord(DataUpdateEnum.ConIfNotExistsInsert) Then
+                            If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                 vScrollId = .ScrollID
                             Else
                                 ErrorStr = ErrorStr & oTxn.ErrorStr
@@ -290,7 +290,7 @@ ChargesDone:
                     .CurrencyCode = pCurrencyCode
                     If .IsValid Then
                         If pValidateOnly = False Then
-                            If .InsertUpdateRecord(DataUpdateEnum.ConIfNotExistsInsert) Then
+                            If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                 vScrollId = .ScrollID
                                 FlashMsg = FlashMsg & String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0744"), ObjDep.Acno, ObjDep.DepositAmount, .TrnAuto) & "|"
                             Else
@@ -335,7 +335,7 @@ ChargesDone:
                     .CurrencyCode = pCurrencyCode
                     If .IsValid Then
                         If pValidateOnly = False Then
-                            If .InsertUpdateRecord(DataUpdateEnum.ConIfNotExistsInsert) Then
+                            If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                 vScrollId = .ScrollID
                                 FlashMsg = FlashMsg & String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0744"), ObjDep.Acno, ObjDep.DepositAmount, .TrnAuto) & "|"
                             Else
@@ -356,12 +356,12 @@ ChargesDone:
                     objAcMaster.Status = AccountStatusEnum.ClosedAccount
                     objAcMaster.Supervisor = Operator_Renamed
                     If pValidateOnly = False Then
-                        objAcMaster.InsertUpdateRecord(DataUpdateEnum.ConIfNotExistsUpdate)
+                        objAcMaster.InsertUpdateRecord(DataUpdateEnum.Update)
                     End If
                     ObjDep.Status = AccountStatusEnum.ClosedAccount
                     ObjDep.ClosingDate = pOperative
                     If pValidateOnly = False Then
-                        ObjDep.InsertUpdateRecord(DataUpdateEnum.ConIfNotExistsUpdate)
+                        ObjDep.InsertUpdateRecord(DataUpdateEnum.Update)
                     End If
                     ObjLien = New bLien
                     ' The lien is released only if one exists for this account and deposit number.
@@ -382,7 +382,7 @@ ChargesDone:
                         ObjLien.Authorised = 1
                         ObjLien.blnIsCalledFromBGCancellation = True
                         If pValidateOnly = False Then
-                            ObjLien.InsertUpdateRecord(DataUpdateEnum.ConIfNotExistsUpdate)
+                            ObjLien.InsertUpdateRecord(DataUpdateEnum.Update)
                         End If
                     End If
                 End With
@@ -430,7 +430,7 @@ ChargesDone:
                     .CurrencyCode = pCurrencyCode
                     If .IsValid Then
                         If pValidateOnly = False Then
-                            If .InsertUpdateRecord(DataUpdateEnum.ConIfNotExistsInsert) Then
+                            If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                 vScrollId = .ScrollID
                                 FlashMsg = FlashMsg & String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0744"), .AcNo, .Amount, .TrnAuto) & "|"
                             Else
@@ -451,7 +451,7 @@ ChargesDone:
                     .CrDr = 6
                     If .IsValid Then
                         If pValidateOnly = False Then
-                            If .InsertUpdateRecord(DataUpdateEnum.ConIfNotExistsInsert) Then
+                            If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                 vScrollId = .ScrollID
                                 FlashMsg = FlashMsg & String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0744"), .AcNo, .Amount, .TrnAuto) & "|"
                             Else

@@ -94,7 +94,7 @@ Partial Public Class bGuaranteeIssue
                             lngAvlBal = objAc.AccountMaster.DrawingPower + objAc.AccountMaster.ClearBalance
                         End If
                         ' Insurance-type installations skip the balance check entirely.
-                        If GetBankNature() <> Enums.ModuleTypesEnum.Insurance Then
+                        If GetBankNature() <> Enums.EnumClass.ModuleTypesEnum.Insurance Then
                             If lngAvlBal < lngMarginAmount Then
                                 ErrorStr = ErrorStr & String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0761"), lngRefAcAvlBal, lngAvlBal, lngMarginAmount) & "|"
                                 Return False
@@ -238,13 +238,13 @@ Partial Public Class bGuaranteeIssue
                 If objFD.GetRecord(FDAcno, 1, 0, Nothing, 0, 0) Then
                     objFD.MaturityDate = DateAdd("m", ExtPrdMM, objFD.MaturityDate)
                     objFD.MaturityDate = DateAdd("d", ExtPrdDD, objFD.MaturityDate)
-                    objFD.InsertUpdateRecord(DataUpdateEnum.OnlyUpdate)
+                    objFD.InsertUpdateRecord(DataUpdateEnum.Update)
                 End If
 
                 blnIsPassClick = True
                 ' The guarantee is saved before the commission is posted for real, and the history
                 ' row is marked valid only after a successful save.
-                If InsertUpdateRecord(DataUpdateEnum.OnlyUpdate, False) Then
+                If InsertUpdateRecord(DataUpdateEnum.Update, False) Then
                     PostAcEntriesOnBGExtend(False)
                     Call objHist.UpdateValidIndicator(pAcno, pGuaranteeNo, pSupervisor, 1, ExtendedOnDate)
                     Return True
@@ -323,7 +323,7 @@ Partial Public Class bGuaranteeIssue
                     .CurrencyCode = pCurrencyCode
                     If .IsValid() Then
                         If pValidateOnly = False Then
-                            If .InsertUpdateRecord(DataUpdateEnum.NewRecord) Then
+                            If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                 vScrollId = .ScrollID
                                 FlashMsg = FlashMsg & String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0744"), .AcNo, .Amount, .TrnAuto) & "|"
                             Else
@@ -341,7 +341,7 @@ Partial Public Class bGuaranteeIssue
                     .CurrencyCode = pCurrencyCode
                     If .IsValid() Then
                         If pValidateOnly = False Then
-                            If .InsertUpdateRecord(DataUpdateEnum.NewRecord) Then
+                            If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                 vScrollId = .ScrollID
                                 FlashMsg = FlashMsg & String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0744"), .AcNo, .Amount, .TrnAuto) & "|"
                             Else
@@ -406,7 +406,7 @@ Partial Public Class bGuaranteeIssue
                 End If
 
                 blnIsRejectClick = True
-                InsertUpdateRecord(DataUpdateEnum.OnlyUpdate, True)
+                InsertUpdateRecord(DataUpdateEnum.Update, True)
 
                 RejectExtend = True
             Else
@@ -452,7 +452,7 @@ Partial Public Class bGuaranteeIssue
                     ' through UpdateValidIndicator.
                     .ValidInd = 0
                     .ExtendDate = gWorkingDateOfHO()
-                    .InsertUpdateRecord(DataUpdateEnum.NewRecord)
+                    .InsertUpdateRecord(DataUpdateEnum.Insert)
                     blnSuccess = True
                 End With
 

@@ -391,12 +391,12 @@ Public Class bGuaranteeLimit : Inherits BusinessCommon : Implements IDisposable
                 rsMain = New DataTable
                 Call GetRecord(Nothing, Nothing)
             End If
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.vbAdd Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain.Rows.Add(rsMain.NewRow())
             End If
             FillRs()
             InsertUpdateRecord = objData.InsertUpdateRecord(rsMain)
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.vbAdd Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' LimitNo is read back from row 0 after the save, so any value the data layer puts
                 ' there becomes the object's LimitNo.
                 Me.LimitNo = rsMain.Rows(0).Item("LimitNo")
@@ -405,7 +405,7 @@ Public Class bGuaranteeLimit : Inherits BusinessCommon : Implements IDisposable
             ' And binds tighter than Or, so this reads as "saved and adding" or "saved and editing
             ' during Pass". A plain edit never touches the credit line, because blnPass is True
             ' only inside Pass.
-            If InsertUpdateRecord And UpdateMode = Enums.EnumClass.DataUpdateEnum.vbAdd Or InsertUpdateRecord And UpdateMode = Enums.EnumClass.DataUpdateEnum.vbEdit And blnPass Then
+            If InsertUpdateRecord And UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Or InsertUpdateRecord And UpdateMode = Enums.EnumClass.DataUpdateEnum.Update And blnPass Then
                 ' Compares against the raw values 1 and 2. An ordinary entry adds its limit to
                 ' credit-line usage when it is first saved. An entry from new account opening adds
                 ' it only when it is passed.
@@ -417,7 +417,7 @@ Public Class bGuaranteeLimit : Inherits BusinessCommon : Implements IDisposable
                         ' this point, so a failed credit-line write returns False but leaves that
                         ' record in place.
                         objCredit.UsedNonFundAmt = objCredit.UsedNonFundAmt + Limit
-                        InsertUpdateRecord = objCredit.InsertUpdateRecord(EnumClass.DataUpdateEnum.vbEdit)
+                        InsertUpdateRecord = objCredit.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                     Else
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0766") & "|" 'Invalid Customer Credit Line .So Limit is not adjustable.
                         InsertUpdateRecord = False
@@ -532,7 +532,7 @@ ExitFn:
                 ' again.
                 blnPass = True
 
-                Me.InsertUpdateRecord(EnumClass.DataUpdateEnum.vbEdit)
+                Me.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                 ' Pass returns True here without checking the result of InsertUpdateRecord.
                 Pass = True
                 blnPass = False
@@ -568,7 +568,7 @@ ExitFn:
                 Me.Authorised = 1
                 Me.Status = StatusEnum.vbRejected
                 blnReject = True
-                If Me.InsertUpdateRecord(EnumClass.DataUpdateEnum.vbEdit) = False Then GoTo ExitFn
+                If Me.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update) = False Then GoTo ExitFn
                 'Here we are adjusting used security amount
                 'In this case coz of insert instruction security does doesn't get updated when we Authorise the new operation
                 'So on reject we don't come to know which security is def for which GL.
@@ -585,11 +585,11 @@ ExitFn:
                 ' Usage is reduced by the full Limit before the limit record is marked rejected.
                 ' Reject returns True only if both writes succeed.
                 objCredit.UsedNonFundAmt = objCredit.UsedNonFundAmt - Me.Limit
-                If objCredit.InsertUpdateRecord(EnumClass.DataUpdateEnum.vbEdit) Then
+                If objCredit.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update) Then
                     Me.Supervisor = pSupervisor
                     Me.Authorised = 1
                     Me.Status = StatusEnum.vbRejected
-                    If (Me.InsertUpdateRecord(EnumClass.DataUpdateEnum.vbEdit)) Then
+                    If (Me.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)) Then
                         Reject = True
                     End If
                 Else

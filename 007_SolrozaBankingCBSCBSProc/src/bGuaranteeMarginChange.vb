@@ -376,7 +376,7 @@ Public Class bGuaranteeMarginChange
                 rsMain = New DataTable
                 GetRecord(0)
             End If
-            If UpdateMode = DataUpdateEnum.NewDataMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 rsMain.Rows.Add(rsMain.NewRow)
             End If
             FillRs()
@@ -720,7 +720,7 @@ Public Class bGuaranteeMarginChange
                         ' debit on the charge account.
                         .CurrencyCode = gAcCurrency(mCustomerAc)
                         If .IsValid Then
-                            If .InsertUpdateRecord(DataUpdateEnum.NewDataMode) = True Then
+                            If .InsertUpdateRecord(DataUpdateEnum.Insert) = True Then
                                 ' vScrollId and FlashMsg end up describing the last voucher
                                 ' posted.
                                 vScrollId = .ScrollID
@@ -750,7 +750,7 @@ Public Class bGuaranteeMarginChange
                         .VoucherType = VoucherTypesEnum.BankGuarantee
                         .CurrencyCode = gAcCurrency(mCustomerAc)
                         If .IsValid Then
-                            If .InsertUpdateRecord(DataUpdateEnum.NewDataMode) = True Then
+                            If .InsertUpdateRecord(DataUpdateEnum.Insert) = True Then
                                 vScrollId = .ScrollID
                                 FlashMsg = FlashMsg & String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0744"), .AcNo, .Amount, .TrnAuto) & "|"
                             Else
@@ -830,7 +830,7 @@ Public Class bGuaranteeMarginChange
                     Return False
                 End If
                 If mOnlyValidate = False Then
-                    .InsertUpdateRecord(DataUpdateEnum.NewDataMode)
+                    .InsertUpdateRecord(DataUpdateEnum.Insert)
                     vScrollId = .ScrollID
                     If mTDBatchNumber = 0 Then
                         mTDBatchNumber = .TDBatchNumber

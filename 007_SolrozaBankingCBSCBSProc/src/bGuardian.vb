@@ -143,7 +143,7 @@ Public Class bGuardian
 
             If rsMain Is Nothing Then rsMain = New DataTable
 
-            If UpdateMode = EnumClass.DataUpdateEnum.dAdd Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
 
                 ' For an add, rsMain is replaced by the lookup of record 0 for this branch before
                 ' the row is added.

@@ -490,7 +490,7 @@ Public Class bGuardianSignatures
 
             ' Insert mode always starts a fresh row, dropping any record loaded earlier into
             ' rsMain.
-            If rsMain Is Nothing Or UpdateMode = CBSEnums.EnumClass.DataUpdateEnum.eInsertMode Then
+            If rsMain Is Nothing Or UpdateMode = CBSEnums.EnumClass.DataUpdateEnum.Insert Then
                 ' GetRecord(-1) reloads rsMain so that NewRow gets the table's columns.
                 GetRecord(-1)
                 rsNew = rsMain.NewRow()
@@ -501,7 +501,7 @@ Public Class bGuardianSignatures
                 rsNew = rsMain.NewRow()
                 rsMain.Rows.Add(rsNew)
 
-            ElseIf UpdateMode = CBSEnums.EnumClass.DataUpdateEnum.eUpdateMode AndAlso Not rsMain Is Nothing Then
+            ElseIf UpdateMode = CBSEnums.EnumClass.DataUpdateEnum.Update AndAlso Not rsMain Is Nothing Then
                 ' RecordChanges compares the row still holding the database values with the
                 ' properties. It must run before FillRs overwrites that row, or no differences
                 ' would be found.
@@ -516,7 +516,7 @@ Public Class bGuardianSignatures
             ' line.
             mvarAuto = rsMain.Rows(0).Item("Auto")
 
-            If UpdateMode = CBSEnums.EnumClass.DataUpdateEnum.eInsertMode Then
+            If UpdateMode = CBSEnums.EnumClass.DataUpdateEnum.Insert Then
                 ADDChangeHistory(BranchCode, "GuardianSignatures", "Auto", "Sign-Photo Add/Update for Guardian", "Sign-Photo Add/Update For Guardian :" & Auto, Auto, 0, OperatorId, 0, 0, CType(EntryNode, Short), Auto, 0, Nothing, Nothing, 0)
             End If
 
@@ -542,7 +542,7 @@ Public Class bGuardianSignatures
 
             RecordChanges = False
 
-            If UpdateMode = CBSEnums.EnumClass.DataUpdateEnum.eInsertMode Then
+            If UpdateMode = CBSEnums.EnumClass.DataUpdateEnum.Insert Then
                 RecordChanges = True
                 Exit Function
             End If
@@ -750,7 +750,7 @@ Public Class bGuardianSignatures
 
                 If Not rsAccount.Rows(0).IsNull("PrevAuto") Then lPreAuto = CInt(rsAccount.Rows(0).Item("PrevAuto"))
 
-                If intPassReject = CBSEnums.EnumClass.TransactionPassRejectEnum.ePassFlag Then
+                If intPassReject = CBSEnums.EnumClass.TransactionPassRejectEnum.Pass Then
 
                     ' The maker cannot authorise their own entry. This check applies to passing
                     ' only; a reject by the same operator is allowed.
@@ -818,7 +818,7 @@ Public Class bGuardianSignatures
                         ErrorStr = "Error While Passing The Record|"
                     End If
 
-                ElseIf intPassReject = CBSEnums.EnumClass.TransactionPassRejectEnum.eRejectFlag Then
+                ElseIf intPassReject = CBSEnums.EnumClass.TransactionPassRejectEnum.Reject Then
 
                     For j = 0 To rsAccount.Rows.Count - 1
 

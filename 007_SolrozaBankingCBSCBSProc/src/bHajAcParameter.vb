@@ -101,7 +101,7 @@ Public Class bHajAcParameter
             ' For a new record this lookup gives rsMain its columns. FillRs always writes Rows(0),
             ' so the appended row is only the one saved when the lookup returned no rows. An
             ' update needs an earlier GetRecord to have loaded rsMain.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.NewData Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 GetRecord("")
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)

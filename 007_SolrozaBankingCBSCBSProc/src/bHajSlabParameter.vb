@@ -138,7 +138,7 @@ Public Class bHajSlabParameter
 
         Try
             Dim d As New dHajSlabParameter
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.NewData Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 ' The appended row is only the one saved when no slab exists yet for this
                 ' currency and type. Otherwise FillProperties replaces the properties with the
                 ' stored values, and FillRs, which always writes Rows(0), fills the existing

@@ -321,7 +321,7 @@ Public Class bHajTransaction
         Dim dData As dHajTransaction
         Try
             dData = New dHajTransaction
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.NewRecord Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 ' Replaces rsMain with the table returned for key 0, and the new row takes its
                 ' columns. The added row is row 0, which FillRs fills, only when that lookup
                 ' returns no rows.

@@ -258,7 +258,7 @@ Public Class bHoInwardChqTrn
             ' On insert, GetRecord(0) replaces rsMain, so NewRow is built after it to get the
             ' columns that call returns. EntryDate is set after it so a loaded value cannot
             ' overwrite the working date.
-            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Insert_Renamed Then
+            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord(0)
                 dtRow = rsMain.NewRow
@@ -268,7 +268,7 @@ Public Class bHoInwardChqTrn
             End If
             ' The summary totals change only on insert with a branch, so passing a batch later (an
             ' Update) does not count its books twice.
-            If UpdateMode = EnumClass.DataUpdateEnum.Insert_Renamed AndAlso BranchCode > 0 Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert AndAlso BranchCode > 0 Then
                 objBchkBookSum = New bChequeBookSummary
                 blnRecExist = objBchkBookSum.GetRecord(BranchCode)
                 ' Example: Pages 25 and NoofBooks 4 adds 4 to Pages25. For an unlisted size the
@@ -288,12 +288,12 @@ Public Class bHoInwardChqTrn
                 ' The summary is saved before the batch row. Its result in blnSuccess is
                 ' overwritten by the batch save, so only the batch save's result is returned.
                 If blnRecExist Then
-                    blnSuccess = objBchkBookSum.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update_Renamed)
+                    blnSuccess = objBchkBookSum.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                 Else
                     ' BranchCode is set only for a new summary record. An existing record already
                     ' carries it from GetRecord.
                     objBchkBookSum.BranchCode = BranchCode
-                    blnSuccess = objBchkBookSum.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert_Renamed)
+                    blnSuccess = objBchkBookSum.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                 End If
             End If
             FillRs()
@@ -354,7 +354,7 @@ Public Class bHoInwardChqTrn
                         ' Uses .Pages after it is assigned above, so the step always equals this
                         ' batch's page size.
                         intStartPage = intStartPage + .Pages
-                        blnSuccess = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert_Renamed)
+                        blnSuccess = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                     End With
                 Next i
                 AuthoDate = dteAuthoDate
@@ -362,7 +362,7 @@ Public Class bHoInwardChqTrn
                 Supervisor = iSpr
                 ' In Update mode rsMain is kept from GetRecord, so the existing row is changed in
                 ' place and no new row is added.
-                blnSuccess = InsertUpdateRecord(EnumClass.DataUpdateEnum.Update_Renamed)
+                blnSuccess = InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
             End If
             PassReject = blnSuccess
         Catch ex As Exception

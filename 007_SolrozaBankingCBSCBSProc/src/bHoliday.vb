@@ -105,12 +105,12 @@ Public Class bHoliday
             objData = New CBSData.dHoliday
             ' Reloads rsMain from the data layer with id 0, so that NewRow below has the columns
             ' the data layer returns.
-            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.dAdd Then
+            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord(0)
             End If
 
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.dAdd Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)
             Else
@@ -121,7 +121,7 @@ Public Class bHoliday
 
             ' This must run before FillRs. It compares the stored row with the new property
             ' values, and after FillRs they would match, so nothing would be logged.
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.dUpdate Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Update Then
                 Call RecordChanges()
             End If
 
@@ -131,7 +131,7 @@ Public Class bHoliday
             ' Reloads the properties from the saved row, so any value the data layer wrote into it
             ' shows up, including the Code used in the history entry below.
             Call FillProperties()
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.dAdd Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' A branch of 0 is logged as 9999. RecordChanges applies the same rule.
                 If CorrectedBranchCode = 0 Then
                     CorrectedBranchCode = 9999

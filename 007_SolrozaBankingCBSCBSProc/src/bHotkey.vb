@@ -133,14 +133,14 @@ Public Class bHotKey
                 rsMain = New DataTable
             End If
 
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.dAdd Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' Loads the table with an empty key so that NewRow has the data layer's columns.
                 ' This call sets ErrorStr when nothing matches, and its result is ignored here.
                 Call GetRecord("")
                 rsMain.Rows.Add(rsMain.NewRow)
             End If
 
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.dUpdate Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Update Then
                 ' Must precede FillRs, for the same reason as in bHoliday: afterwards the row
                 ' already holds the new values. With no loaded row, this call throws.
                 Call RecordChanges()
@@ -151,7 +151,7 @@ Public Class bHotKey
             ' After the save, HotKey reads back in its stored trimmed, upper-case form.
             Call FillProperties()
 
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.dAdd Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 If CorrectedBranchCode = 0 Then
                     CorrectedBranchCode = 9999
                 End If

@@ -105,7 +105,7 @@ Public Class bHotKeyUser
                 rsMain = New DataTable
             End If
 
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.dAdd Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' Loads the table with an empty key and user 0 so that NewRow has the data layer's
                 ' columns. Any not-found ErrorStr this sets is ignored.
                 Call GetRecord("", 0)

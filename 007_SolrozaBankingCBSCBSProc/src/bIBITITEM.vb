@@ -83,7 +83,7 @@ Public Class bIBITITEM
             dbIBITITEM = New CBSData.dIBITITEM
             ' In update mode rsMain must already hold the record loaded by GetRecord. Or evaluates
             ' both sides.
-            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.AddModeEnum Then
+            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 Call GetRecord(0)                               'open records
                 dr = rsMain.NewRow()
                 rsMain.Rows.Add(dr)

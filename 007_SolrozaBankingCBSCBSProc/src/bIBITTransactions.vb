@@ -519,14 +519,14 @@ Public Class bIBITTransactions : Inherits BusinessCommon
 
         Try
             Dim dIBIT As New dIBITTransactions
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.AddMode Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' Auto 0 is passed only to obtain the table. FillRs writes Rows(0), so add mode
                 ' relies on this lookup returning no row. The appended row is then the only one.
                 GetRecord(mvarBranchCode, mvarTrnDate, 0)
             End If
 
-            If UpdateMode = DataUpdateEnum.AddMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 dr = rsMain.NewRow()
 
                 rsMain.Rows.Add(dr)
@@ -599,7 +599,7 @@ Public Class bIBITTransactions : Inherits BusinessCommon
                 Exit Function
             End If
 
-            If iPassInd = Solroza.Banking.CBS.Enums.EnumClass.TransactionPassRejectEnum.RejectInd Then
+            If iPassInd = Solroza.Banking.CBS.Enums.EnumClass.TransactionPassRejectEnum.Reject Then
                 ' Rejecting on the responding side clears the response fields, which FillRs then
                 ' stores as null. The originating approval and RSupervisor are left as they are.
                 If pInd = 3 Or pInd = 4 Then
@@ -622,7 +622,7 @@ Public Class bIBITTransactions : Inherits BusinessCommon
                 Exit Function
             End If
 
-            If iPassInd = Solroza.Banking.CBS.Enums.EnumClass.TransactionPassRejectEnum.PassInd Then
+            If iPassInd = Solroza.Banking.CBS.Enums.EnumClass.TransactionPassRejectEnum.Pass Then
 
                 ' Maker-checker rule: the approver pSpr must differ from the operator who entered
                 ' that side of the transaction.
@@ -703,7 +703,7 @@ Public Class bIBITTransactions : Inherits BusinessCommon
                     .Authorised = 1
                     .TrnProcessType = TransProcessEnum.CBSClearing
 
-                    If .InsertUpdateRecord(DataUpdateEnum.AddMode) Then
+                    If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                         oLastTrnSrl = .TrnAuto
                         .AcNo = mvarOContraAcno
                         .VoucherType = VoucherTypesEnum.SystemGenerated
@@ -712,7 +712,7 @@ Public Class bIBITTransactions : Inherits BusinessCommon
                         ' cannot both fire, because the first sets .CrDr, not mvarCrDr.
                         If mvarCrDr = 3 Then .CrDr = 6
                         If mvarCrDr = 6 Then .CrDr = 3
-                        If .InsertUpdateRecord(DataUpdateEnum.AddMode) Then
+                        If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                             OContraLastTrnSrl = .TrnAuto
                             poutScrollID = .ScrollID
                             poutTDBatchNo = .TDBatchNumber
@@ -747,13 +747,13 @@ Public Class bIBITTransactions : Inherits BusinessCommon
                     .VoucherType = mvarRVoucherType
                     .VoucherTakenFrom = mvarRVoucherTakenFrom
                     .TrnProcessType = TransProcessEnum.CBSClearing
-                    If .InsertUpdateRecord(DataUpdateEnum.AddMode) Then
+                    If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                         oLastTrnSrl = .TrnAuto
                         .AcNo = mvarRContraAcno
                         .VoucherType = VoucherTypesEnum.SystemGenerated
                         If mvarCrDr > 3 Then .CrDr = 6
                         If mvarCrDr < 4 Then .CrDr = 3
-                        If .InsertUpdateRecord(DataUpdateEnum.AddMode) Then
+                        If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                             OContraLastTrnSrl = .TrnAuto
                             poutScrollID = .ScrollID
                             poutTDBatchNo = .TDBatchNumber

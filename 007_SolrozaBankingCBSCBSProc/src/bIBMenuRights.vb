@@ -119,12 +119,12 @@ Public Class bIBMenuRights
 
             ' An insert reloads rsMain through the data layer so the table has the columns that
             ' FillRs writes by name.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Inserted Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord(mvarUserId, "")
             End If
 
-            If UpdateMode = DataUpdateEnum.Inserted Then rsMain.Rows.Add(rsMain.NewRow)
+            If UpdateMode = DataUpdateEnum.Insert Then rsMain.Rows.Add(rsMain.NewRow)
 
             ' FillRs writes Rows(0). In update mode that is the row loaded by an earlier
             ' GetRecord, so GetRecord must run first.

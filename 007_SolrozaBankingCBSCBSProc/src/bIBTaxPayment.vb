@@ -195,14 +195,14 @@ Public Class bIBTaxPayment
 
 				' In add mode the table is reloaded from the data layer with keys 0, 0 and an
 				' empty year, which drops any row loaded earlier.
-				If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.AddMode Then
+				If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
 					rsMain = New DataTable
 					GetRecord(0, 0, "")
 				End If
 
 				' FillRs writes only Rows(0), so the new row is the one filled and saved only when
 				' that reload returned no rows.
-				If UpdateMode = Enums.EnumClass.DataUpdateEnum.AddMode Then rsMain.Rows.Add(rsMain.NewRow)
+				If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then rsMain.Rows.Add(rsMain.NewRow)
 
 				' In update mode this overwrites the row last loaded by GetRecord, so a record
 				' should be loaded first.

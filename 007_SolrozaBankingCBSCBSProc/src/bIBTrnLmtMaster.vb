@@ -469,7 +469,7 @@ Public Class bIBTrnLmtMaster
             With New dIBTrnLmtMaster
                 ' Or evaluates both sides. That is harmless here because neither side has side
                 ' effects.
-                If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.duEnumAdd Then
+                If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                     ' Immediately replaced by the table that GetRecord returns on the next line.
                     rsMain = New DataTable
                     ' Empty keys are used only to get a table with the right columns, and the
@@ -479,7 +479,7 @@ Public Class bIBTrnLmtMaster
                     GetRecord("", "")
                 End If
 
-                If UpdateMode = DataUpdateEnum.duEnumAdd Then
+                If UpdateMode = DataUpdateEnum.Insert Then
                     ' The new row becomes row 0 only when the table loaded above had no rows.
                     ' FillRs always writes to row 0.
                     rsMain.Rows.Add(rsMain.NewRow())

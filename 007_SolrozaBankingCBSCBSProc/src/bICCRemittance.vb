@@ -777,7 +777,7 @@ Partial Public Class bICCRemittance
 
             ' A new record draws its batch number from the branch sequence, unless IsMultipleEntry
             ' is 1, in which case the caller's BatchNo is kept.
-            If UpdateMode = EnumClass.DataUpdateEnum.New_Record Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 rsMain = objdICCRemittance.GetRecord(0, 0, Nothing)                '   The RecordSet is not filled
                 ' with values - rsMain Enh. CL13
                 '   Just to obtain the Structure of the Recordset.
@@ -992,14 +992,14 @@ Partial Public Class bICCRemittance
                 End If
                 If pMarkRecOnly = True Then
                     If RecType = 1 Then
-                        If (mTmpICCObj.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update_Record) = False) Then
+                        If (mTmpICCObj.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update) = False) Then
                             fMarkICCRecAuthorised = False
                             ErrorStr = ErrorStr & mTmpICCObj.ErrorStr
                         Else
                             Continue For
                         End If
                     Else
-                        If (mTmpIBCObj.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update_Record, 0, 0) = False) Then
+                        If (mTmpIBCObj.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update, 0, 0) = False) Then
                             fMarkICCRecAuthorised = False
                             ErrorStr = ErrorStr & mTmpIBCObj.ErrorStr
                         Else
@@ -1026,7 +1026,7 @@ Partial Public Class bICCRemittance
                         TempObj.remtsupervisor = Supervisor
                         TempObj.remtglno = GLAccount
 
-                        If TempObj.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update_Record) = False Then
+                        If TempObj.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update) = False Then
                             ErrorStr = ErrorStr & TempObj.ErrorStr
                             fMarkICCRecAuthorised = False
                         End If
@@ -1041,7 +1041,7 @@ Partial Public Class bICCRemittance
                         mTmpIBCObj.recamount = vColRemtBatch.Item(ItemCount).CreditAmount
                         mTmpIBCObj.recsupervisor = CStr(Supervisor)
                         mTmpIBCObj.remtglno = GLAccount
-                        If mTmpIBCObj.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update_Record, 0, 0) = False Then
+                        If mTmpIBCObj.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update, 0, 0) = False Then
                             ErrorStr = ErrorStr & mTmpIBCObj.ErrorStr
                             fMarkICCRecAuthorised = False
                         End If
@@ -1117,7 +1117,7 @@ Partial Public Class bICCRemittance
                         Else
                             TempObj.OperationType = EnumClass.EnIBcOperationType.enuUnRemit
                         End If
-                        If TempObj.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update_Record) = True Then
+                        If TempObj.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update) = True Then
                             Continue For
                         Else
                             fMarkICCIBCRecRevoke = False

@@ -85,7 +85,7 @@ Public Class bIMFCode
 
             Try
                 Dim drMain As DataRow
-                If UpdateMode = Enums.EnumClass.DataUpdateEnum.NewRecord Then
+                If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                     ' The new row is added to whatever table rsMain holds, so that table must
                     ' already have the Code, Descr, LangId and brlf columns.
                     drMain = rsMain.NewRow
@@ -140,7 +140,7 @@ Public Class bIMFCode
 
             cIMFCode = CType(cIMFCode, CBSData.dIMFCode)
 
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.NewRecord Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 If rsMain Is Nothing Then
                     rsMain = New DataTable
                 End If
@@ -148,7 +148,7 @@ Public Class bIMFCode
 
             ' GetRecord(0) replaces rsMain with the data layer's result for ID 0, and FillRs then
             ' adds the new row to that table.
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.NewRecord Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 GetRecord(0)
             Else
                 ' This must run before FillRs, because it compares row 0's stored values with the

@@ -345,7 +345,7 @@ Public Class bITaxPattern
             ' that lookup returns a row, FillProperties overwrites every property the caller set.
             ' FillRs also writes into Rows(0), which is the row added below only when the lookup
             ' came back empty.
-            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.giDataInsertMode Then
+            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 GetRecord(0, Nothing)
                 CreateDate = CurrentDate
                 If blnRateUpdate = True Then
@@ -372,7 +372,7 @@ Public Class bITaxPattern
             ' Rereads the properties from the row just written, so they hold the stored form. For
             ' example, a CorrectionRemark of "" is stored as DBNull and read back as "".
             FillProperties()
-            If UpdateMode = EnumClass.DataUpdateEnum.giDataInsertMode Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' A branch code of 0 is replaced by 9999 before the change history is written.
                 ' RecordChanges applies the same rule.
                 If CorrectedBranchCode = 0 Then CorrectedBranchCode = 9999
@@ -420,7 +420,7 @@ Public Class bITaxPattern
                     ' again.
                     rsMain = rsData
                     RecordChanges()
-                    iRes = InsertUpdateRecord(EnumClass.DataUpdateEnum.giDataInsertMode)
+                    iRes = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
 
                 End If
 
@@ -533,14 +533,14 @@ Public Class bITaxPattern
     Public Function PassReject(ByVal iSpr As Integer, ByVal intITAXNo As Short, ByVal vStartDate As Object, ByVal intPassReject As EnumClass.TransactionPassRejectEnum) As Boolean
         Try
             If GetRecord(intITAXNo, vStartDate) Then
-                If intPassReject = EnumClass.TransactionPassRejectEnum.giTransactionPass Then
+                If intPassReject = EnumClass.TransactionPassRejectEnum.Pass Then
                     Supervisor = iSpr
                     Authorised = 1
                 Else
                     Supervisor = iSpr
                     Authorised = 9
                 End If
-                If InsertUpdateRecord(EnumClass.DataUpdateEnum.giDataAuthorise) Then
+                If InsertUpdateRecord(EnumClass.DataUpdateEnum.AuthoriseRecord) Then
                     PassReject = True
                 End If
             End If

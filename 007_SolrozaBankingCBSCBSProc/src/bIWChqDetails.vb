@@ -562,7 +562,7 @@ Public Class bIWChqDetails
             dData = New CBSData.dIWChqDetails
             ' Or evaluates both conditions, which is harmless here because neither has side
             ' effects.
-            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.NewData Then
+            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' Loading with Auto 0 is used to get rsMain with the table's columns. The new
                 ' row becomes row 0, the one FillRs fills, only when this lookup returns no
                 ' rows.
@@ -608,7 +608,7 @@ Public Class bIWChqDetails
                 If pPassTrn = EnumClass.TransactionPassRejectEnum.Reject Then mvarStatus = 9
                 ' Because the record was just loaded, rsMain is set and this mode is not
                 ' NewData, so the save updates the loaded row rather than adding one.
-                PassReject = Me.InsertUpdateRecord(EnumClass.DataUpdateEnum.Autherised)
+                PassReject = Me.InsertUpdateRecord(EnumClass.DataUpdateEnum.AuthoriseRecord)
             End If
         Catch ex As Exception
             Throw VSTLError(ex, "InsertUpdateRecord", g_modName)

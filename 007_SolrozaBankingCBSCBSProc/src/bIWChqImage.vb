@@ -127,7 +127,7 @@ Public Class bIWChqImage
         Dim dbRecord As dIWChqImage
         Try
             dbRecord = New dIWChqImage
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.enuInsert Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 ' GetRecord with Auto 0 reloads rsMain from the data layer before a new row is
                 ' added. FillRs writes into Rows(0), so the added row is the one filled only when
                 ' that lookup returns no rows.

@@ -128,7 +128,7 @@ Public Class bIncomeTax
             ' A new or first save loads a table through GetRecord(0) and adds a blank row to it;
             ' FillRs always writes Rows(0), so the added row is the one filled only when that
             ' table held no rows.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.AddNew Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 GetRecord(0)
                 dr = rsMain.NewRow
 
@@ -137,7 +137,7 @@ Public Class bIncomeTax
             ' RecordChanges must run before FillRs: it compares the properties with the values
             ' still held in Rows(0), and after FillRs that row already holds the new values, so no
             ' change would be logged.
-            If AddEdit = AcAddEditEnum.Edit Then RecordChanges()
+            If AddEdit = AcAddEditEnum.Modify Then RecordChanges()
 
             FillRs()
             InsertUpdateRecord = datIncomeTax.InsertUpdateRecord(rsMain)

@@ -24,14 +24,14 @@ Public Class bInsSlabDtlColl
         Try
             Dim i As Short
             For i = 1 To mcolInsuranceSlabDtl.Count()
-                If UpdateMode = DataUpdateEnum.NewDataMode Then
+                If UpdateMode = DataUpdateEnum.Insert Then
                     ObjInsuranceSlab = mcolInsuranceSlabDtl.Item(i)
                     If i = 1 Then
                         Index = ObjDInsuranceSlab.GetNextSerialNo(mcolInsuranceSlabDtl.Item(i).Acno, mcolInsuranceSlabDtl.Item(i).LimitNumber, mcolInsuranceSlabDtl.Item(i).SecurityCode, mcolInsuranceSlabDtl.Item(i).SecuritySrNo)
                         ObjDInsuranceSlab = Nothing
                     End If
                     ObjInsuranceSlab.SerialNo = Index
-                ElseIf UpdateMode = DataUpdateEnum.ModifyMode Then
+                ElseIf UpdateMode = DataUpdateEnum.Update Then
                     ' In modify mode the stored row is reloaded by its full key and only the
                     ' address, city, risk factor and remarks are copied onto it. Any other field
                     ' edited on the collection item is not saved.

@@ -79,14 +79,14 @@ Public Class bInstructingAuthority
             Dim dIF As New Solroza.Banking.CBS.CBSData.dInstructingAuthority
             If rsMain Is Nothing Then rsMain = New DataTable : GetRecord(Code)
             Dim aRow As DataRow
-            If UpdateMode = DataUpdateEnum.NewDataMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 aRow = rsMain.NewRow()
                 rsMain.Rows.Add(aRow)
             End If
 
             ' RecordChanges has to run before FillRs, while Rows(0) still holds the stored Descr
             ' to compare against.
-            If UpdateMode = DataUpdateEnum.ModifyMode Then
+            If UpdateMode = DataUpdateEnum.Update Then
                 RecordChanges()
             End If
 
@@ -96,7 +96,7 @@ Public Class bInstructingAuthority
             ' Reloads the properties from the saved row, so stored nulls come back in their
             ' defaulted form.
             FillProperties()
-            If UpdateMode = DataUpdateEnum.NewDataMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' Creation is logged only in new mode; modify mode logs through RecordChanges
                 ' instead.
                 ADDChangeHistory(9999, "InstructingAuthority", "Code", Code, "New Code " & Code, Code, 0, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, Code, 0.0, Nothing, Nothing, Nothing)

@@ -151,7 +151,7 @@ Public Class bInstrumentFavouring
             ' GetRecord(0) is used only to get an empty table of the right shape. FillRs writes
             ' Rows(0), so the added row is saved only while no stored row has Auto 0. If one did,
             ' its values would also overwrite these properties.
-            If UpdateMode = DataUpdateEnum.NewDataMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 GetRecord(0)
                 rsMain.Rows.Add(rsMain.NewRow)
             End If

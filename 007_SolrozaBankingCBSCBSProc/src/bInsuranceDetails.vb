@@ -429,7 +429,7 @@ Partial Public Class bInsuranceDetails : Inherits BusinessCommon
             obj = New dInsuranceDetails
             ' Or evaluates both sides. That does no harm here, because comparing UpdateMode does
             ' not depend on rsMain.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.enuInsert Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 ' Reloads rsMain so that NewRow gets the table's columns. This also replaces
                 ' InsSlabDetailsList.
                 GetRecord(0, 0, SecurityCode, 0)
@@ -440,7 +440,7 @@ Partial Public Class bInsuranceDetails : Inherits BusinessCommon
                 CreatedOn = gWorkingDateOfHO()
             End If
             'now an update operation
-            If UpdateMode = DataUpdateEnum.enuUpDate Then
+            If UpdateMode = DataUpdateEnum.Update Then
                 RecordChanges()
             End If
             ' FillRs always writes into Rows(0).

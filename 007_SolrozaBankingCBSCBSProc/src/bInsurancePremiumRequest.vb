@@ -733,11 +733,11 @@ Public Class bInsurancePremiumRequest
             ' For a new record, the table is reloaded with policy number -1 so that it has the
             ' columns FillRs writes to, and the new row is added to it. DueDate must already hold
             ' a date at this point, or CDate throws.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.AddMode Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord(-1, CDate(Me.DueDate), Nothing, "XT")
             End If
-            If UpdateMode = DataUpdateEnum.AddMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)
             Else
@@ -850,13 +850,13 @@ Public Class bInsurancePremiumRequest
                             ' transaction object is reused, so amount, voucher type, operator and
                             ' the other fields carry over from the credit; only account, side and
                             ' particulars change.
-                            If .InsertUpdateRecord(DataUpdateEnum.AddMode) Then
+                            If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                 .AcNo = objinsurancecontrol.AmortizationGLAcno
                                 .CrDr = TransactionNatureEnum.Debit
                                 .Particulars = "Insurace Premium Appropriation Voucher " & objinsurancecontrol.AmortizationGLAcno
                                 .Authorised = 1
                                 .TrnProcessType = TransProcessEnum.DayEnd
-                                .InsertUpdateRecord(DataUpdateEnum.AddMode)
+                                .InsertUpdateRecord(DataUpdateEnum.Insert)
                             End If
                         End With
 
@@ -1116,13 +1116,13 @@ Public Class bInsurancePremiumRequest
                                     ' As with appropriation, the reserve GL is debited only after
                                     ' the P&L credit was saved. The new leg reuses the amount and
                                     ' voucher settings set above.
-                                    If .InsertUpdateRecord(DataUpdateEnum.AddMode) Then
+                                    If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                         .AcNo = dblreservAccountNo
                                         .CrDr = TransactionNatureEnum.Debit
                                         .Particulars = "Insurace Premium reserve Voucher " & objinsurancecontrol.InsurancePLAcno
                                         .Authorised = 1
                                         .TrnProcessType = TransProcessEnum.DayEnd
-                                        .InsertUpdateRecord(DataUpdateEnum.AddMode)
+                                        .InsertUpdateRecord(DataUpdateEnum.Insert)
                                     End If
 
                                 End With

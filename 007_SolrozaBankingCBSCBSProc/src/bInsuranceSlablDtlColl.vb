@@ -197,9 +197,9 @@ Partial Public Class bInsuranceSlablDtlColl
                             End If
                         End If
                         If IsNothing(blnByCustNo) Then
-                            Add(DataUpdateEnum.ModeAddOnly, True)
+                            Add(DataUpdateEnum.Insert, True)
                         Else
-                            Add(DataUpdateEnum.ModeAddOnly, True, blnByCustNo, blnNewCustSecLine)
+                            Add(DataUpdateEnum.Insert, True, blnByCustNo, blnNewCustSecLine)
                         End If
                     End If
                 End If

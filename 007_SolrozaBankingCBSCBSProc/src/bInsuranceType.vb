@@ -126,7 +126,7 @@ Public Class bInsuranceType
             ' For a new record, GetRecord loads rsMain first so that NewRow gets the table's
             ' columns. Other modes expect rsMain to already hold the row from an earlier
             ' GetRecord.
-            If UpdateMode = DataUpdateEnum.ModeAddNew Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 Call GetRecord(0)
                 rowobj = rsMain.NewRow
                 rsMain.Rows.Add(rowobj)

@@ -258,7 +258,7 @@ Partial Public Class bIntApply
                     .IsEntryFromIntApply = True
                     .IsEntryFromSBIntApply = True
                     ' Returns the result of the insert.
-                    If .InsertUpdateRecord(DataUpdateEnum.eInsert) = True Then
+                    If .InsertUpdateRecord(DataUpdateEnum.Insert) = True Then
                         Return True
                     Else
                         Return False
@@ -373,7 +373,7 @@ Partial Public Class bIntApply
                                 .TodAtInt = 1
                                 ' The credit TOD daily entry is written only after the limit
                                 ' insert succeeds, using the limit number it produced.
-                                If .InsertUpdateRecord(DataUpdateEnum.eInsert) = True Then
+                                If .InsertUpdateRecord(DataUpdateEnum.Insert) = True Then
 
                                     If dsqlCmd Is Nothing Then dsqlCmd = New dDailytransactions
                                     dsqlCmd.InsertSBCATODEntry(pAutoNo, pBranchCode, pTrnDate, pAcno, .LimitNumber,
@@ -429,7 +429,7 @@ Partial Public Class bIntApply
                 .TrnType = 21
                 .Authonode = objDailyTrans.EntryNode
                 .LetterDate = DBNull.Value
-                .InsertUpdateRecord(DataUpdateEnum.eInsert)
+                .InsertUpdateRecord(DataUpdateEnum.Insert)
             End With
         Catch ex As Exception
             Throw VSTLError(ex, "GenerateCFATransactionForInt", g_modName)

@@ -285,7 +285,7 @@ Partial Public Class bIntApply
                                     objDInt.InsertIntApplDtl_FromIntApply(drAcMst("Acno"), drAcMst("BranchCode"), ApplyDate, IntApplyDt.AddDays(1), ApplyDate, CrInt, DrInt, PnlInt, AgClgInt, FLDSIQCrInt, AccuInt, Ind7, intIndDr, intIndCr, intIndPnl, dblTaxOnCrInt, TaxOnDrInt)
                                 End If
                             End If
-                        ElseIf objDInt.DBType = DataBaseTypeEnum.MSSQL Then
+                        ElseIf objDInt.DBType = DataBaseTypeEnum.SQLSERVER Then
                             ' On MSSQL the detail row goes through the stored-procedure
                             ' variant with the same arguments.
                             objDInt.InsertIntApplDtl_FromIntApply_Through_SP(drAcMst("Acno"), drAcMst("BranchCode"), ApplyDate, IntApplyDt, ApplyDate, CrInt, DrInt, PnlInt, AgClgInt, FLDSIQCrInt, AccuInt, Ind7, intIndDr, intIndCr, intIndPnl, dblTaxOnCrInt, TaxOnDrInt)

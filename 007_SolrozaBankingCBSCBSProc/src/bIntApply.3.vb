@@ -182,7 +182,7 @@ Partial Public Class bIntApply
                             ' For this bank nature, borrower-type accounts are posted with
                             ' Member_Deposits as the CRDR value instead of Interest_Received.
                             If enmBankNature = EnumClass.BankNatureEnum.ruralbankmp Then
-                                If (Val(drAcType("IsBorrowerType") & "") = EnumClass.YesNoTypeEnum.Yes) Then
+                                If (Val(drAcType("IsBorrowerType") & "") = EnumClass.YesNoEnum.Yes) Then
                                     vnDTCrDr = EnumClass.CRDR.Member_Deposits
                                     vsDTParticular = "Normal Dr. Int. "
                                 Else
@@ -275,7 +275,7 @@ Partial Public Class bIntApply
                             .TillDate = drAcMst("IntCalcStDate")
                             .Particulars = " Dr. Interest - Applied on " & CStr(CDate(ApplyDate))
 
-                            .InsertUpdateRecord((DataUpdateEnum.Add))
+                            .InsertUpdateRecord((DataUpdateEnum.Insert))
                         End With
                     End If
                 Next

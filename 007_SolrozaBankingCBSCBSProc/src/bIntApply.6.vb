@@ -169,7 +169,7 @@ Partial Public Class bIntApply
                     .TrnProcessType = TransProcessEnum.TDIntApplication
                     ' A zero amount writes nothing and leaves lngDailyAuto unchanged.
                     If .Amount <> 0 Then
-                        If .InsertUpdateRecord(DataUpdateEnum.UpdateRecord) Then
+                        If .InsertUpdateRecord(DataUpdateEnum.Update) Then
                             lngDailyAuto = .TrnAuto
                         Else
                             ErrorStr = ErrorStr & .ErrorStr

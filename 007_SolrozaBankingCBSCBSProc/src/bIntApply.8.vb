@@ -124,7 +124,7 @@ Partial Public Class bIntApply
                             ' A failed journal insert appends its error and jumps past the final
                             ' save. No provision rows from this run are stored, but journal
                             ' entries already inserted for earlier groups or legs stay posted.
-                            If .InsertUpdateRecord(DataUpdateEnum.TransactionAdd) Then
+                            If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                             Else
                                 ErrorStr = ErrorStr & mvarDailyTrans.ErrorStr
                                 GoTo ExitProc

@@ -1125,7 +1125,7 @@ Public Class bIntCalc
                         objlateint.InterestDue = mAmount
                         objlateint.LateInt = mrate * mAmount * mDays / 36500
                         objlateint.Status = 0
-                        objlateint.InsertUpdateRecord(DataUpdateEnum.Insert_Record)
+                        objlateint.InsertUpdateRecord(DataUpdateEnum.Insert)
                     End If
                 Next
             End With
@@ -1241,7 +1241,7 @@ Public Class bIntCalc
                 .SystemGenerated = 1
                 .TrnProcessType = TransProcessEnum.TODLateInt
                 .EntryNode = mTerminalId
-                .InsertUpdateRecord(DataUpdateEnum.Insert_Record)
+                .InsertUpdateRecord(DataUpdateEnum.Insert)
                 ' The same transaction object is reused for the contra leg. Amount, date, ledger,
                 ' voucher, operator and authorisation values carry over from the first leg; only
                 ' the fields set here change.
@@ -1258,7 +1258,7 @@ Public Class bIntCalc
                     .EntryNode = mTerminalId
                     .SystemGenerated = 1
                     .TrnProcessType = TransProcessEnum.TODLateInt
-                    .InsertUpdateRecord(DataUpdateEnum.Insert_Record)
+                    .InsertUpdateRecord(DataUpdateEnum.Insert)
                 End If
             End With
             If gBaseType(pAcno) = 5 Then
@@ -1267,7 +1267,7 @@ Public Class bIntCalc
                     ' For loans the same amount is added to both DueInterest and RecInterest.
                     mLoanDetails.DueInterest += pAmount
                     mLoanDetails.RecInterest += pAmount
-                    mLoanDetails.InsertUpdateRecord(DataUpdateEnum.Update_Record)
+                    mLoanDetails.InsertUpdateRecord(DataUpdateEnum.Update)
                 End If
             End If
             ' Marks every unposted late-interest log row of the account as posted once the
@@ -1351,7 +1351,7 @@ Public Class bIntCalc
                             obLateIntLog.PenalInt = mLateIntOnPrAmt
                             obLateIntLog.PrincipleDue = mPrDue
                             obLateIntLog.Status = 0
-                            obLateIntLog.InsertUpdateRecord(DataUpdateEnum.Insert_Record)
+                            obLateIntLog.InsertUpdateRecord(DataUpdateEnum.Insert)
                         End If
                         mTotLateIntOnIntAmt = mTotLateIntOnIntAmt + mLateIntOnIntAmt
                         mTotLateIntOnPrAmt = mTotLateIntOnPrAmt + mLateIntOnPrAmt

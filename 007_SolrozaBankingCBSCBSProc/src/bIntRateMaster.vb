@@ -532,15 +532,15 @@ Public Class bIntRateMaster
 
             ' Before a new record there is no table to write into. The lookup with account 0 is
             ' run only to get the table's columns so a blank row can be added.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.NewDataMode Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 GetRecord(0, InterestRateTypeEnum.SavingsInterestRate, StartingDate) 'We need daat structure to lop thru control
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)
             End If
             ' Modify mode with nothing loaded has no row for FillRs to overwrite, so it is saved
             ' as a new record instead.
-            If ((Not rsMain Is Nothing) AndAlso (UpdateMode = DataUpdateEnum.ModifyMode) AndAlso (rsMain.Rows.Count = 0)) Then
-                UpdateMode = DataUpdateEnum.NewDataMode
+            If ((Not rsMain Is Nothing) AndAlso (UpdateMode = DataUpdateEnum.Update) AndAlso (rsMain.Rows.Count = 0)) Then
+                UpdateMode = DataUpdateEnum.Insert
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)
             End If
@@ -548,8 +548,8 @@ Public Class bIntRateMaster
             ' This must run before FillRs and the save. RecordChanges fetches the stored record as
             ' the baseline and compares the edited properties against it, and after the save the
             ' old values are gone.
-            If AddEdit = AcAddEditEnum.ADD_Button_1 And UpdateMode = DataUpdateEnum.ModifyMode Then
-                RecordChanges(DataUpdateEnum.ModifyMode)
+            If AddEdit = AcAddEditEnum.Add And UpdateMode = DataUpdateEnum.Update Then
+                RecordChanges(DataUpdateEnum.Update)
             End If
 
             ' Properties are written into rsMain only here, after the modify history has been
@@ -562,8 +562,8 @@ Public Class bIntRateMaster
                 FillProperties()
                 ' The new-record history entry is written after FillProperties, so it carries Auto
                 ' as read back from rsMain after the save.
-                If AddEdit = AcAddEditEnum.ADD_Button_1 And UpdateMode = DataUpdateEnum.NewDataMode Then
-                    RecordChanges(DataUpdateEnum.NewDataMode) 'Changedetails n History
+                If AddEdit = AcAddEditEnum.Add And UpdateMode = DataUpdateEnum.Insert Then
+                    RecordChanges(DataUpdateEnum.Insert) 'Changedetails n History
                 End If
             End If
             InsertUpdateRecord = blnDone
@@ -656,7 +656,7 @@ Public Class bIntRateMaster
                 intModCode = 19
             End If
 
-            If UpdateMode = DataUpdateEnum.NewDataMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' The "New Record" text passed as the old value is what ReverseInterestDetails
                 ' looks for to delete the record. Changing it here breaks that reversal.
                 objHist.AddChanges(BranchCode, pBatchID, "IntRateMaster", "Auto", "New Record", "New Record", "New Record", "New Interest Record", Acno, 0, ddate, lngUserID, 0, 0, 0, DBNull.Value, Auto_Renamed, RateType, intModCode)

@@ -252,7 +252,7 @@ Public Class bIntRatePickUpGen : Inherits BusinessCommon
                 With pobjIntRtPkMst
                     .Code = Code
                     .Description = Description
-                    tmpRes = .InsertUpdateRecord(EnumClass.DataUpdateEnum.NEW_RECORD)
+                    tmpRes = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                 End With
             Else
                 tmpRes = True
@@ -263,18 +263,18 @@ Public Class bIntRatePickUpGen : Inherits BusinessCommon
             ' the result.
             If tmpRes = True Then
                 With pobjIntRtPkCat
-                    tmpRes = .InsertByRs(EnumClass.DataUpdateEnum.NEW_RECORD, mvarRsCat)
+                    tmpRes = .InsertByRs(EnumClass.DataUpdateEnum.Insert, mvarRsCat)
                 End With
             End If
             pobjIntRtPkCat = Nothing
             If tmpRes = True Then
                 With pobjIntRtPkCat
-                    tmpRes = pobjIntRtPkSlab.InsertByRs(EnumClass.DataUpdateEnum.NEW_RECORD, mvarRsSlab)
+                    tmpRes = pobjIntRtPkSlab.InsertByRs(EnumClass.DataUpdateEnum.Insert, mvarRsSlab)
                 End With
             End If
             If tmpRes = True Then
                 With pobjIntRtPkCat
-                    tmpRes = pobjIntRtPkLmt.InsertByRs(EnumClass.DataUpdateEnum.NEW_RECORD, mvarRsLmt)
+                    tmpRes = pobjIntRtPkLmt.InsertByRs(EnumClass.DataUpdateEnum.Insert, mvarRsLmt)
                 End With
             End If
             Return tmpRes

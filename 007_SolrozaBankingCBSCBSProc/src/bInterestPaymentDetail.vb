@@ -334,7 +334,7 @@ Partial Public Class bInterestPaymentDetail
 
             ' Or evaluates both sides. A new record always starts from a fresh table with one
             ' blank row.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.NewDataMode Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' Account 0 and deposit 0 are used here only to get a table with the right columns
                 ' for NewRow.
@@ -345,7 +345,7 @@ Partial Public Class bInterestPaymentDetail
 
             ' RecordChanges compares the loaded row in rsMain against the current properties, so
             ' it has to run before FillRs overwrites that row.
-            If AddEdit = AcAddEditEnum.AcEditMode Then
+            If AddEdit = AcAddEditEnum.Modify Then
                 RecordChanges(UpdateMode)
             End If
 
@@ -433,7 +433,7 @@ Partial Public Class bInterestPaymentDetail
             date_VB = FetchWorkingDate(BranchCode)
             ' A new record is logged as a single "New Record" entry under the Auto field, and the
             ' field-by-field comparison is skipped.
-            If UpdateMode = DataUpdateEnum.NewDataMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 CBhist.AddChanges(BranchCode, pBatchID, tmpHistTable, "Auto", "New Record", "New Record", "New Record", "New Record", Acno, DepositNumber, date_VB, pCorrOpr, 0, 0, 0, System.DBNull.Value, Auto_Renamed, CrDrInd, lTRAN_RECTYPE, Nothing)
                 Exit Function
             End If

@@ -183,7 +183,7 @@ Public Class bTDSProjection : Inherits BusinessCommon
 
         Try
             dataClass = New dTDSProjection
-            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.adModeAdd Then
+            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' The lookup for account 0 and serial 0 replaces rsMain. Add mode relies on it
                 ' returning no rows. If it returned any, FillProperties would overwrite the
@@ -409,7 +409,7 @@ Public Class bInterestProjection : Inherits BusinessCommon
 
         Try
             dataClass = New dInterestProjection
-            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.adModeAdd Then
+            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' Any row returned for account 0 would overwrite the caller's properties
                 ' through FillProperties and become the Rows(0) that FillRS fills.

@@ -199,7 +199,7 @@ Partial Public Class bIntroducer
 
             ' With no table loaded, or in Add mode, the account's table is fetched first so the
             ' new row gets its columns. Or evaluates both sides.
-            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Add Then
+            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 GetRecord(Acno)
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)

@@ -164,7 +164,7 @@ Public Class bInwClgSignVerify
             If IsNothing(rsMain) Then
                 rsMain = New DataTable
             End If
-            If UpdateMode = DataUpdateEnum.ADDNEW Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' For a new record this loads the table for key 0 so the new row is built on the
                 ' table from the data layer. The False result and message for an empty match are
                 ' ignored here.

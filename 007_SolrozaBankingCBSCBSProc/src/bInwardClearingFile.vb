@@ -390,7 +390,7 @@ Partial Public Class bInwardClearingFile
 
 			' With no record loaded, the save is always an insert, whatever UpdateMode says.
 			' Otherwise the row from the last GetRecord is updated in place.
-			If rsMain Is Nothing OrElse UpdateMode = DataUpdateEnum.enuAddNew Then
+			If rsMain Is Nothing OrElse UpdateMode = DataUpdateEnum.Insert Then
 				'All this condition will be executed while inserting a record
 				GetRecord(0)
 				dr = rsMain.NewRow

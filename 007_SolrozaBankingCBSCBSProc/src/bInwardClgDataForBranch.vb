@@ -204,7 +204,7 @@ Partial Public Class bInwardClgDataForBranch
 			
 			' Plain Or evaluates both tests, which is harmless here. With no record loaded, the
 			' save is treated as an insert.
-			If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.enuAddNew Then
+			If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
 				GetRecord(0)
 				dr = rsMain.NewRow
 				rsMain.Rows.Add(dr)

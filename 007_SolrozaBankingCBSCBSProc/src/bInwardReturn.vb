@@ -99,7 +99,7 @@ Public Class bInwardReturn
             obj = New dInwardReturn
             ' Both operands of Or are evaluated. With no table loaded, any save is treated as a
             ' new entry, even in update mode. That includes a save after Dispose.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.NewEnrty Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 ' Reloads rsMain with Auto 0 to get a table for the new row, and ignores the
                 ' Boolean result. FillRs writes to Rows(0), so the added row only gets the values
                 ' if this lookup returns no rows.

@@ -166,7 +166,7 @@ Public Class bJointNames
         Dim dbRecord As dJointNames
         Try
             dbRecord = New dJointNames
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.enuInsert Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 ' GetRecord with record number 0 reloads rsMain before a new row is added. FillRs
                 ' fills Rows(0), which is the new row only when that lookup found nothing.
                 GetRecord(mvarBranchCode, 0)

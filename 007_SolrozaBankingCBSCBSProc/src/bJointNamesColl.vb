@@ -197,7 +197,7 @@ Public Class bJointNamesColl
                             objJN.BirthDate = .Item(intCounter).BirthDate
                             objJN.CustNo = .Item(intCounter).CustNo
                             objJN.Status = .Item(intCounter).Status
-                            Call objJN.InsertUpdateRecord(DataUpdateEnum.UpdateRecord)
+                            Call objJN.InsertUpdateRecord(DataUpdateEnum.Update)
                             If Me.RecordChanges = True Then
                                 'Insert into change history
                                 If .Item(intCounter).Status <> clsJointNamesColl.Item(intCounter).Status Then
@@ -234,7 +234,7 @@ Public Class bJointNamesColl
                         ' New holders are always inserted with status 0, whatever status they were
                         ' added with.
                         objJN.Status = 0
-                        Call objJN.InsertUpdateRecord(DataUpdateEnum.InsertRecord)
+                        Call objJN.InsertUpdateRecord(DataUpdateEnum.Insert)
                         If RecordChanges = True Then
                             objChanges.AddChanges(CInt(.Item(intCounter).BranchCode), lngNextSerial, "JointNames", "Status", "New Record", "New Record,Cust No:" & CStr(objJN.CustNo), "New Record", "New Record,Cust No:" & CStr(objJN.CustNo), CDbl(.Item(intCounter).Acno), CShort(.Item(intCounter).DepositNumber), FetchWorkingDate((.Item(intCounter).BranchCode)), lngUserID, 0, 0, 0, DBNull.Value, objJN.Auto_Renamed, 0, AccountOpeningProcessEnum.Modify, Nothing)
 

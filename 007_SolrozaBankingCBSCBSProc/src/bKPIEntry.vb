@@ -233,14 +233,14 @@ Public Class bKPIEntry
 				GetRecord(KPIMstCode, KPIFactor)
 			End If
 			
-			If UpdateMode = EnumClass.DataUpdateEnum.dAddMode Then
+			If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
 				Dim newRow As DataRow = rsMain.NewRow
 				rsMain.Rows.Add(newRow)
 			End If
 			
 			' RecordChanges must run before FillRs. It compares the row as loaded with the new
 			' property values, and after FillRs they would always match.
-			If UpdateMode = EnumClass.DataUpdateEnum.dUpdateMode Then
+			If UpdateMode = EnumClass.DataUpdateEnum.Update Then
 				RecordChanges()
 			End If
 			
@@ -251,7 +251,7 @@ Public Class bKPIEntry
 			' after the save.
 			FillProperties()
 			
-			If UpdateMode = EnumClass.DataUpdateEnum.dAddMode Then
+			If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
 				' Only new entries get this single "New code" history line. Updates are logged
 				' field by field in RecordChanges.
 				ADDChangeHistory(9999, "KPIEntry", "code", mvarCode, "New code " & Code, Code, 0, EntryOpr, EntryOpr, 1, EntryNode, Code)

@@ -170,7 +170,7 @@ Public Class bKPIMst
             If IsNothing(rsMain) Then
                 rsMain = New DataTable
             End If
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Add_Renamed Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' Called to fill rsMain for the new row. The return value is ignored because the
                 ' record will not exist yet.
                 GetRecord(0)
@@ -180,7 +180,7 @@ Public Class bKPIMst
             ' RecordChanges must run before FillRs. It compares the row's stored values with the
             ' properties, and after FillRs the row already holds the new values, so no change
             ' would be found.
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Update_Renamed Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Update Then
                 RecordChanges()
             End If
 
@@ -192,7 +192,7 @@ Public Class bKPIMst
                 FillProperties()
             End If
             'write changehistory   
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Add_Renamed Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ADDChangeHistory(9999, "KPIMst", "Code", CStr(mvarCode), "New Code" & Code, Code, 0,
                                 EntryOpr, EntryOpr, 1, EntryNode, Code, 0, Nothing, Nothing, 0)
             End If

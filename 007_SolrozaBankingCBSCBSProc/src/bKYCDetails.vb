@@ -618,7 +618,7 @@ Public Class bKYCDetails
             ' NewDataMode builds the table here. GetRecord(0) is called for the column layout
             ' of the data layer's table. When it finds no row, the row added next becomes
             ' Rows(0), the row FillRs writes.
-            If rsMain Is Nothing OrElse UpdateMode = DataUpdateEnum.NewDataMode Then
+            If rsMain Is Nothing OrElse UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord(0)
                 rsMain.Rows.Add(rsMain.NewRow)
@@ -628,7 +628,7 @@ Public Class bKYCDetails
             ' compare equal and no history would be written. An edit save therefore needs an
             ' earlier GetRecord that returned True; otherwise Rows(0) does not exist and the
             ' save throws.
-            If UpdateMode = DataUpdateEnum.EditDataMode Then RecordChanges(UpdateMode)
+            If UpdateMode = DataUpdateEnum.Update Then RecordChanges(UpdateMode)
 
             FillRs()
             InsertUpdateRecord = objData.InsertUpdateRecord(rsMain)
@@ -663,7 +663,7 @@ Public Class bKYCDetails
             RecordChanges = False
             ' A new record has no earlier values to log, so the result is True with nothing
             ' written.
-            If UpdateMode = DataUpdateEnum.NewDataMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 RecordChanges = True
                 Exit Function
             End If

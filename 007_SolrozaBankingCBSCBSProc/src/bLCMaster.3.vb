@@ -184,7 +184,7 @@ Partial Public Class bLCMaster
 
             lDLCMaster = New dLCMaster
 
-            If UpdateMode = DataUpdateEnum.dataModify Then
+            If UpdateMode = DataUpdateEnum.Update Then
 
                 ' A retirement is saved onto the Custom record, so that is the record looked up.
                 ' When it exists, the lookup result is discarded and FillRs writes into the rsMain
@@ -201,7 +201,7 @@ Partial Public Class bLCMaster
                         ' row; a zero LCNo would otherwise be stored as NULL.
                         LCNo = lDLCMaster.GexMaxLCNo()
                     End If
-                    Me.mvarMode = DataUpdateEnum.dataNew
+                    Me.mvarMode = DataUpdateEnum.Insert
                 End If
             Else
 

@@ -117,7 +117,7 @@ Partial Public Class bLCMaster
                             .FreezSupervisor = pSupervisor
                             .FreezAuthoNode = pAuthoNode
                             .FreezAuthorisetime = Now
-                            If .InsertUpdateRecord(DataUpdateEnum.Create) Then
+                            If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                 ' The new freeze's Auto is stored on the LC row keyed by lcno and
                                 ' LcDate, so later amendments and cancellations can find it
                                 ' through FreezAuto.

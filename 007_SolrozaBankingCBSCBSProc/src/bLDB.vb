@@ -175,7 +175,7 @@ Public Class bLDB
             ' pKeyFld holds Code and pKeyValue holds PEnUS; both go to the change history as
             ' Double.
             pKeyValue = CStr(PEnUS)
-            If UpdateMode = DataUpdateEnum.InsertMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 rsMainRow = rsMain.NewRow
             Else
                 rsMainRow = rsMain.Rows(0)
@@ -232,7 +232,7 @@ Public Class bLDB
                     End If
                     rsMainRow.Item("GramCode") = GramCode
             End Select
-            If UpdateMode = DataUpdateEnum.InsertMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 rsMain.Rows.Add(rsMainRow)
             End If
         Catch myError As Exception
@@ -320,11 +320,11 @@ Public Class bLDB
             dblDB = New dLDB
 
 
-            If UpdateMode = DataUpdateEnum.InsertMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 If rsMain Is Nothing Then rsMain = New DataTable
             End If
 
-            If UpdateMode = DataUpdateEnum.InsertMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' In insert mode rsMain is replaced by the table the data layer returns for code
                 ' 0, so the row built in FillRs has that table's columns.
                 Call GetRecord(LDbCode, 0)

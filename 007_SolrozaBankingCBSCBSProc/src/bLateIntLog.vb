@@ -206,7 +206,7 @@ Public Class bLateIntLog
 
         Try
             mvarBusObj = New dLateIntLog
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.NewDataMode Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' The condition 1=2 matches no row, so this gives the table's columns with no
                 ' data. A single blank row is then added to it.
                 GetRecord(Auto_Renamed, dbHelper.GetSelectQuery("lateintlog") & " where 1=2")

@@ -298,7 +298,7 @@ Partial Public Class bLcControl
 
         Try
             vDCContCharges = New dLcControl
-            If UpdateMode = DataUpdateEnum.Edit_Mode Then
+            If UpdateMode = DataUpdateEnum.Update Then
                 vRs = vDCContCharges.GetRecord(Currency, "")
                 If vRs.Rows.Count = 0 Then
                     ' The count check showed the table is empty, so the row added below becomes

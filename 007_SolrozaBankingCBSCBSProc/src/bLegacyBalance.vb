@@ -414,7 +414,7 @@ Public Class bLegacyBalance
 
             ' An update needs a row loaded by an earlier successful GetRecord. If nothing has been
             ' loaded, the record is treated as new even when the mode is not Create.
-            If (rsMain Is Nothing) Or (UpdateMode = EnumClass.DataUpdateEnum.Create) Then
+            If (rsMain Is Nothing) Or (UpdateMode = EnumClass.DataUpdateEnum.Insert) Then
                 ' Nothing becomes 0 for both the Double and the Integer parameter, so this looks
                 ' up account 0 in branch 0 to get the table's columns. FillRs only writes row 0,
                 ' so the row added below is the one saved only when this lookup returns no rows.

@@ -659,7 +659,7 @@ Public Class bLien
             ' GetRecord is called even for a new lien so that rsMain carries the lien table's
             ' columns for NewRow. If Auto_Renamed matches a stored row, FillProperties
             ' replaces the caller's property values with that row.
-            If rsMain Is Nothing OrElse UpdateMode = DataUpdateEnum.InsertMode Then
+            If rsMain Is Nothing OrElse UpdateMode = DataUpdateEnum.Insert Then
                 GetRecord(Auto_Renamed)
                 ' When no supervisor has signed the noting, the noting and effective dates are
                 ' taken from the branch working date, not from the caller.
@@ -683,13 +683,13 @@ Public Class bLien
                 RecordChanges()
             End If
 
-            If UpdateMode = DataUpdateEnum.UpdateMode Then
+            If UpdateMode = DataUpdateEnum.Update Then
                 ' Authorised 2 marks an edited or cancelled lien that still needs
                 ' authorisation. Pass tells it apart from a new lien (1) and then closes a
                 ' correction batch instead of posting noting charges.
                 If blnPass = False And blnReject = False And blnIsCalledFromBGCancellation = False Then
                     Authorised = 2
-                    If AddEdit = AcAddEditEnum.AcEditMode Then
+                    If AddEdit = AcAddEditEnum.Modify Then
                         RecordChanges()
                     End If
                 End If
@@ -698,7 +698,7 @@ Public Class bLien
             FillRs()
             Result = lvarData.InsertUpdateRecord(rsMain)
 
-            If UpdateMode = DataUpdateEnum.InsertMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' The new row's Auto and ReferanceNumber are read back so that Pass and Reject
                 ' can address this lien later.
                 Auto_Renamed = rsMain.Rows(0).Item("Auto")
@@ -900,7 +900,7 @@ Public Class bLien
             ' In edit mode only the growth is tested. Example: stored 10,000, new 15,000,
             ' charges 100 gives 5,100. With 4,000 available, the check fails. A cancellation
             ' (Indicator 9) skips the amount test.
-            If AddEdit = AcAddEditEnum.AcEditMode And (Indicator <> 9) Then
+            If AddEdit = AcAddEditEnum.Modify And (Indicator <> 9) Then
                 If Amount + NotingCharges - mvarOldLienAmt > ValidLienAmount Then
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1014") & "|"
                     IsValid = False
@@ -926,7 +926,7 @@ Public Class bLien
                 Else
                     ' A negative clear balance on the reference account only adds a warning
                     ' when a deposit lien is cancelled. It does not block the save.
-                    If Indicator = 9 And (AddEdit <> AcAddEditEnum.AcEditMode) Then
+                    If Indicator = 9 And (AddEdit <> AcAddEditEnum.Modify) Then
                         If DepositNumber > 0 Then
                             If crLienRefAcBalance < 0 Then
                                 WarningMessage = WarningMessage & GetBusinessMessage(BusinessResource.CommonResource, "Msg1016") & "|"
@@ -1098,7 +1098,7 @@ Public Class bLien
                     ' setting 2, and writes no change history.
                     Authorised = 0
                     NotingSpr = iOldCorrectionSpr
-                    If InsertUpdateRecord(DataUpdateEnum.UpdateMode) Then
+                    If InsertUpdateRecord(DataUpdateEnum.Update) Then
                         clAcnt = New bAccounts
                         'Update correct accno in freezing amount
 
@@ -1107,14 +1107,14 @@ Public Class bLien
                             ' lien Amount. A deposit lien only sets the deposit's Lien flag.
                             If DepositNumber = 0 Then
                                 clAcnt.AccountMaster.FreezingAmount = clAcnt.AccountMaster.FreezingAmount + Amount
-                                If Not clAcnt.AccountMaster.InsertUpdateRecord(DataUpdateEnum.UpdateMode) Then
+                                If Not clAcnt.AccountMaster.InsertUpdateRecord(DataUpdateEnum.Update) Then
                                     ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg1024") & "|"
                                     Pass = False
                                     Exit Try
                                 End If
                             Else
                                 clAcnt.DepositMaster.Lien = 1
-                                If clAcnt.DepositMaster.InsertUpdateRecord(DataUpdateEnum.UpdateMode) = False Then
+                                If clAcnt.DepositMaster.InsertUpdateRecord(DataUpdateEnum.Update) = False Then
                                     ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg1025") & "|"
                                     Pass = False
                                     Exit Try
@@ -1157,7 +1157,7 @@ Public Class bLien
                     Authorised = 0
                     Indicator = 9
                     CancelSpr = iOldCorrectionSpr
-                    If InsertUpdateRecord(DataUpdateEnum.UpdateMode) Then
+                    If InsertUpdateRecord(DataUpdateEnum.Update) Then
                         clAcnt = New bAccounts
                         'Update correct accno in freezing amount'
                         If clAcnt.GetRecord(AcNo, DepositNumber) Then
@@ -1165,7 +1165,7 @@ Public Class bLien
                                 ' This reverses the amount added to FreezingAmount when the
                                 ' lien was authorised.
                                 clAcnt.AccountMaster.FreezingAmount = clAcnt.AccountMaster.FreezingAmount - Amount
-                                If Not clAcnt.AccountMaster.InsertUpdateRecord(DataUpdateEnum.UpdateMode) Then
+                                If Not clAcnt.AccountMaster.InsertUpdateRecord(DataUpdateEnum.Update) Then
                                     Pass = False
                                     Exit Try
                                 End If
@@ -1185,7 +1185,7 @@ Public Class bLien
                                             If lclsLimitAccount.GetRecord(llMaxAccount, llMaxAuto) = True Then
                                                 lclsLimitAccount.Authorised = 5
                                                 lclsLimitAccount.CorrOpr = iOldCorrectionSpr
-                                                If lclsLimitAccount.InsertUpdateRecord(DataUpdateEnum.UpdateMode) = True Then
+                                                If lclsLimitAccount.InsertUpdateRecord(DataUpdateEnum.Update) = True Then
                                                     lclsLimitAccount.Pass(AuthoIDEnum.ClosingOdAutho, BranchCode, llMaxAccount, llMaxAuto, iOldCorrectionSpr, , , clAcnt.DepositMaster.MaturityDate)
                                                 End If
                                             End If
@@ -1207,7 +1207,7 @@ Public Class bLien
 
                                 ' One save persists both the cleared Lien flag and the
                                 ' FDODActivated change.
-                                If clAcnt.DepositMaster.InsertUpdateRecord(DataUpdateEnum.UpdateMode) = False Then
+                                If clAcnt.DepositMaster.InsertUpdateRecord(DataUpdateEnum.Update) = False Then
                                     ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg1025") & "|"
                                     Pass = False
                                     Exit Try
@@ -1433,7 +1433,7 @@ Public Class bLien
             With rsMain
                 ' Field-level entries are written only for edits that are not cancellations. A
                 ' cancellation writes only its date and remark below.
-                If AddEdit = AcAddEditEnum.AcEditMode And (Indicator <> 9) Then
+                If AddEdit = AcAddEditEnum.Modify And (Indicator <> 9) Then
                     If (.Rows(0).Item("Amount") <> Amount) Then
                         clChange.AddChanges(BranchCode, CorrectionBatchNo, "Lien", "Amount", rsMain.Rows(0).Item("Amount"), "Old Amount:" & rsMain.Rows(0).Item("Amount"), Amount, "New Amount:" & Amount, AcNo, DepositNumber, ldbdWorkingDate, CorrectionOpr, 0, 0, NodeID, DBNull.Value, LienForAccount, Auto_Renamed)
                     End If
@@ -1577,14 +1577,14 @@ Public Class bLien
                     .AuthorisationNode = NodeID
                     .OperatorID = NotingSpr
                     .Supervisor = NotingSpr
-                    lblnRet = .InsertUpdateRecord(DataUpdateEnum.InsertMode)
+                    lblnRet = .InsertUpdateRecord(DataUpdateEnum.Insert)
                     .TrnAuto = 0
                     .AcNo = AnsVal
                     .CrDr = TransactionNatureEnum.fcmdebit
                     .Particulars = "Lien Noting PL Charges"
                     .TrnProcessType = TransProcessEnum.BankProcess
                     .SystemGenerated = 1
-                    lblnRet = .InsertUpdateRecord(DataUpdateEnum.InsertMode)
+                    lblnRet = .InsertUpdateRecord(DataUpdateEnum.Insert)
                 End With
                 ' lblnRet holds only the second leg's save result.
                 GenerateLienNotingChargesEntry = lblnRet
@@ -1669,7 +1669,7 @@ Public Class bLien
         Try
             dtWorkingDate = FetchWorkingDate(BranchCode)
             lvarData = New dLien
-            If rsMain Is Nothing OrElse UpdateMode = DataUpdateEnum.InsertMode Then
+            If rsMain Is Nothing OrElse UpdateMode = DataUpdateEnum.Insert Then
                 GetRecord(Auto_Renamed)
                 NotingDate = dtWorkingDate
                 EffectiveDate = dtWorkingDate
@@ -1683,10 +1683,10 @@ Public Class bLien
                 RecordChanges()
             End If
 
-            If UpdateMode = DataUpdateEnum.UpdateMode Then
+            If UpdateMode = DataUpdateEnum.Update Then
                 If blnPass = False And blnReject = False Then
                     Authorised = 0
-                    If AddEdit = AcAddEditEnum.AcEditMode Then
+                    If AddEdit = AcAddEditEnum.Modify Then
                         RecordChanges()
                     End If
                 End If
@@ -1695,7 +1695,7 @@ Public Class bLien
             FillRs()
             Result = lvarData.InsertUpdateRecord(rsMain)
 
-            If UpdateMode = DataUpdateEnum.InsertMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 Auto_Renamed = rsMain.Rows(0).Item("Auto")
                 ReferanceNumber = rsMain.Rows(0).Item("ReferanceNumber")
             End If
@@ -1759,7 +1759,7 @@ Public Class bLien
                 .Status = 0
                 .DenominationFlag = 1
                 .SystemGenerated = 1
-                .InsertUpdateRecord(DataUpdateEnum.InsertMode)
+                .InsertUpdateRecord(DataUpdateEnum.Insert)
 
                 ' 5.3. Credit the PL account number with charges
                 .TrnType = 15
@@ -1780,7 +1780,7 @@ Public Class bLien
 
                 ' Only the second leg's save result decides the return value. The first leg's
                 ' result is not checked.
-                If .InsertUpdateRecord(DataUpdateEnum.InsertMode) = False Then
+                If .InsertUpdateRecord(DataUpdateEnum.Insert) = False Then
                     GenerateLienChargesVoucher = False
                     Exit Function
                 End If

@@ -647,7 +647,7 @@ Public Class bLimit
                 GetRecord = True
                 FrozenLimit = GetFrozenLimit(Acno, LimitNo)
                 If PurposeId > 0 Then PurposeDesc = FillStatisticsDescr(18, PurposeId)
-                If SchemeID > 0 Then SchemeDesc = FillStatisticsDescr(spStatictics.Scheme, SchemeID)
+                If SchemeID > 0 Then SchemeDesc = FillStatisticsDescr(iEnumClass.spStatictics.Scheme, SchemeID)
                 If IndustryID > 0 Then IndustryDesc = FillStatisticsDescr(15, IndustryID)
                 If Nature > 0 Then LimitNatureDesc = FillStatisticsDescr(39, Nature)
                 If SecurityCode > 0 Then SecurtiyNatureDesc = FillStatisticsDescr(38, SecurityCode)
@@ -683,7 +683,7 @@ Public Class bLimit
             End If
             If rsMain Is Nothing Then rsMain = New DataTable
             workingDate = FetchWorkingDate(BranchCode)
-            If UpdateMode = DataUpdateEnum.AddMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
 
                 ' Loads rsMain for limit 0 only to get a table with the limit columns. FillRs
                 ' writes Rows(0), so this relies on that lookup returning no rows, so that the new
@@ -768,7 +768,7 @@ Public Class bLimit
                 ' line.
                 GoTo LineError
             End If
-            If Done = True And UpdateMode = DataUpdateEnum.AddMode Then
+            If Done = True And UpdateMode = DataUpdateEnum.Insert Then
                 ' The limit number is read from the row after the save, so callers see the number
                 ' the save assigned.
                 LimitNumber = CShort(rsMain.Rows(0)("LimitNumber"))
@@ -882,7 +882,7 @@ LineError:
                 If mySecurityDetailsColl.Item(SecDtlSr).Status = 1 Then
                     'newly added row to be passed and inserted
                     mySecurityDetailsColl.Item(SecDtlSr).Authorised = 1
-                    If mySecurityDetailsColl.Item(SecDtlSr).InsertUpdateRecord(DataUpdateEnum.AddMode, False) = False Then
+                    If mySecurityDetailsColl.Item(SecDtlSr).InsertUpdateRecord(DataUpdateEnum.Insert, False) = False Then
                         'note:Supervisor will be same as that present in limit
                         Me.ErrorStr = mySecurityDetailsColl.Item(SecDtlSr).ErrorStr & "|" & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0960") & "|"   '"Error adding security record|"
                         AddSecurityDetails = False
@@ -891,7 +891,7 @@ LineError:
 
                 ElseIf mySecurityDetailsColl.Item(SecDtlSr).Status = 2 Then
                     mySecurityDetailsColl.Item(SecDtlSr).Authorised = 2
-                    If mySecurityDetailsColl.Item(SecDtlSr).InsertUpdateRecord(DataUpdateEnum.AuthorisationMode, False) = False Then
+                    If mySecurityDetailsColl.Item(SecDtlSr).InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord, False) = False Then
                         'note:Supervisor will be same as that present in limit
                         Me.ErrorStr = mySecurityDetailsColl.Item(SecDtlSr).ErrorStr & "|" & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0961") & "|"  '"Error Authorising security record|"
                         AddSecurityDetails = False
@@ -911,13 +911,13 @@ LineError:
                     mySecurityDetailsColl.MyInsuranceMst.SecuritySrNo = mySecurityDetails.SerialNo
                     mySecurityDetailsColl.MyInsuranceMst.Operator_Renamed = Me.Operator_Renamed
                     If mySecurityDetailsColl.MyInsuranceMst.Status = 1 Then
-                        If mySecurityDetailsColl.MyInsuranceMst.InsertUpdateRecord(DataUpdateEnum.AddMode, False) = False Then
+                        If mySecurityDetailsColl.MyInsuranceMst.InsertUpdateRecord(DataUpdateEnum.Insert, False) = False Then
                             ErrorStr = GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0962") '"Error adding insurance record"
                             AddSecurityDetails = False
                             Exit Function
                         End If
                     ElseIf mySecurityDetailsColl.MyInsuranceMst.Status = 2 Then
-                        If mySecurityDetailsColl.MyInsuranceMst.InsertUpdateRecord(DataUpdateEnum.AuthorisationMode, False) = False Then
+                        If mySecurityDetailsColl.MyInsuranceMst.InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord, False) = False Then
                             ErrorStr = GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0963") '"Error Authorising insurance record"
                             AddSecurityDetails = False
                             Exit Function
@@ -943,13 +943,13 @@ LineError:
 
                             ' Slab rows use Flag, not Status: 1 inserts and 2 authorises.
                             If .Item(indSlabNo).Flag = 1 Then
-                                If .Item(indSlabNo).InsertUpdateRecord(DataUpdateEnum.AddMode, False) = False Then
+                                If .Item(indSlabNo).InsertUpdateRecord(DataUpdateEnum.Insert, False) = False Then
                                     ErrorStr = GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0965") '"Error adding insurance slab details"
                                     AddSecurityDetails = False
                                     Exit Function
                                 End If
                             ElseIf .Item(indSlabNo).Flag = 2 Then
-                                If .Item(indSlabNo).InsertUpdateRecord(DataUpdateEnum.AuthorisationMode, False) = False Then
+                                If .Item(indSlabNo).InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord, False) = False Then
                                     ErrorStr = GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0966") '"Error authorising insurance slab details"
                                     AddSecurityDetails = False
                                     Exit Function
@@ -1233,7 +1233,7 @@ CalculationDone:
             End If
 
             If Me.SchemeID > 0 Then
-                SchemeDesc = FillStatisticsDescr(spStatictics.Scheme, Me.SchemeID)
+                SchemeDesc = FillStatisticsDescr(iEnumClass.spStatictics.Scheme, Me.SchemeID)
             End If
 
             If Me.IndustryID > 0 Then
@@ -1497,7 +1497,7 @@ CalculationDone:
         Dim rsA As DataTable
         Try
 
-            If UpdateMode = DataUpdateEnum.AddMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
 
 
                 oDAccounts = New CBSData.dAccounts
@@ -1854,7 +1854,7 @@ CalculationDone:
                     ' The next due date is worked out before the insert, but DueDate, StockMth and
                     ' StockYr were already set from the current one.
                     dtDueDate = DateAdd(DateInterval.Day, StockFreq, dtDueDate)
-                    .InsertUpdateRecord(DataUpdateEnum.AddMode)
+                    .InsertUpdateRecord(DataUpdateEnum.Insert)
                 End With
 
             Loop While CDate(dtDueDate) <= CDate(dtYearDate)
@@ -2081,7 +2081,7 @@ Exitline:
     ''' <summary>
     ''' Returns empty text when the statistics record is missing.
     ''' </summary>
-    Private Function FillStatisticsDescr(ByVal intStCode As spStatictics, ByVal intCode As Short) As String
+    Private Function FillStatisticsDescr(ByVal intStCode As iEnumClass.spStatictics, ByVal intCode As Short) As String
         Dim oBStatictics As bStatistics
         Try
             Dim strDescr As String = ""
@@ -2166,7 +2166,7 @@ Exitline:
             If rsMain.Rows(0)("Amount") <> Amount Then
                 If oBCustomerCreditLine.GetRecord(CustCreditLineNo, CustNo) Then
                     oBCustomerCreditLine.ShadowUsedAmt = oBCustomerCreditLine.ShadowUsedAmt + (Amount - rsMain.Rows(0)("Amount"))
-                    oBCustomerCreditLine.InsertUpdateRecord(DataUpdateEnum.UpdateMode)
+                    oBCustomerCreditLine.InsertUpdateRecord(DataUpdateEnum.Update)
                 End If
             End If
 
@@ -2397,7 +2397,7 @@ Exitline:
             oBCustCrLine = New bCustomerCreditLine
             If oBCustCrLine.GetRecord(pCustCrLineNo, pCustNo) = True Then
                 oBCustCrLine.ShadowUsedAmt = oBCustCrLine.ShadowUsedAmt + pAmount
-                Result = oBCustCrLine.InsertUpdateRecord(DataUpdateEnum.UpdateMode)
+                Result = oBCustCrLine.InsertUpdateRecord(DataUpdateEnum.Update)
             End If
         Catch ex As Exception
             Throw VSTLError(ex, "UpdateCustomerCrLineShadowValue ", g_modName)
@@ -2420,7 +2420,7 @@ Exitline:
             'Fetch the customer credit line record using CustNo, CustCrLineNo
             If oBCustCrLine.GetRecord(pCustCrLineNo, pCustNo) = True Then
                 oBCustCrLine.UsedAmount = oBCustCrLine.UsedAmount + pAmount
-                Result = oBCustCrLine.InsertUpdateRecord(DataUpdateEnum.UpdateMode)
+                Result = oBCustCrLine.InsertUpdateRecord(DataUpdateEnum.Update)
             End If
             oBCustCrLine = Nothing
         Catch ex As Exception

@@ -295,11 +295,11 @@ Partial Public Class bLimitAccount
             End If
             ' Descriptions are filled only for positive codes. For other codes the previous text
             ' stays. These lines run even when validation has already failed.
-            If PurposeId > 0 Then PurposeDesc = FillStatisticsDescr(spStatictics.LimitPurpose, PurposeId)
-            If SchemeID > 0 Then SchemeDesc = FillStatisticsDescr(spStatictics.Scheme, SchemeID)
-            If IndustryID > 0 Then IndustryDesc = FillStatisticsDescr(spStatictics.Industry, IndustryID)
-            If LimitNature > 0 Then LimitNatureDesc = FillStatisticsDescr(spStatictics.LimitNature, LimitNature)
-            If SecurityCode > 0 Then SecurityNatureDesc = FillStatisticsDescr(spStatictics.SecurityNature, SecurityCode)
+            If PurposeId > 0 Then PurposeDesc = FillStatisticsDescr(Enums.iEnumClass.spStatictics.LimitPurpose, PurposeId)
+            If SchemeID > 0 Then SchemeDesc = FillStatisticsDescr(Enums.iEnumClass.spStatictics.Scheme, SchemeID)
+            If IndustryID > 0 Then IndustryDesc = FillStatisticsDescr(Enums.iEnumClass.spStatictics.Industry, IndustryID)
+            If LimitNature > 0 Then LimitNatureDesc = FillStatisticsDescr(Enums.iEnumClass.spStatictics.LimitNature, LimitNature)
+            If SecurityCode > 0 Then SecurityNatureDesc = FillStatisticsDescr(Enums.iEnumClass.spStatictics.SecurityNature, SecurityCode)
             If CustCreditLineNo > 0 Then
                 ' Also sets BankCreditLineCurrency as a side effect.
                 CreditLineTitle = GetBankCrTitle(Acno, CustCreditLineNo)
@@ -324,7 +324,7 @@ Partial Public Class bLimitAccount
     ''' <summary>
     ''' Returns an empty string when no statistics record matches.
     ''' </summary>
-    Private Function FillStatisticsDescr(ByVal intStCode As spStatictics, ByVal intCode As Short) As String
+    Private Function FillStatisticsDescr(ByVal intStCode As Enums.iEnumClass.spStatictics, ByVal intCode As Short) As String
         Dim objStat As bStatistics
         Try
             objStat = New bStatistics

@@ -224,7 +224,7 @@ Exit_Part:
             If objACNew.GetRecord(pAcNo, Nothing, 0, 0.0F, True, True) Then
                 DispAcAlpha = objACNew.AccountType.AlphaCode
                 DispAcCurrency = objACNew.CurrencyCode
-                If Not ((objACNew.BaseType = 2 And basConst.GetBankNature = Enums.EnumBankNature.Commercial) Or objACNew.BaseType = 3 Or objACNew.BaseType = 4 Or objACNew.BaseType = 5) Then
+                If Not ((objACNew.BaseType = 2 And basConst.GetBankNature = Enums.EnumClass.BankNatureEnum.Commercial) Or objACNew.BaseType = 3 Or objACNew.BaseType = 4 Or objACNew.BaseType = 5) Then
                     IsValidAccount = False
                     ErrorStr += GetBusinessMessage(BusinessResource.CommonResource, "Msg0992") & "|"
                 Else
@@ -308,7 +308,7 @@ Exit_Part:
         Dim dbStatistics As bStatistics
         Try
             dbStatistics = New bStatistics
-            If dbStatistics.GetRecord(Enums.EnumClass.spStatictics.Category4, pSecCode, Nothing, "") Then
+            If dbStatistics.GetRecord(Enums.iEnumClass.spStatictics.Category4, pSecCode, Nothing, "") Then
                 If dbStatistics.InsuranceReqd = 1 Then
                     bInsuranceReqd = True
                 Else
@@ -342,7 +342,7 @@ Exit_Part:
 
             If objBCustCreditLine.GetRecord(pCustCrLineNo, lgCustNo, 0) Then
                 objBCustCreditLine.ShadowUsedAmt = objBCustCreditLine.ShadowUsedAmt + pAmount
-                UpdateCustCrLineNewLimitUnAutho = objBCustCreditLine.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Updatation)
+                UpdateCustCrLineNewLimitUnAutho = objBCustCreditLine.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update)
             End If
         Catch ex As Exception
             Throw VSTLError(ex, "UpdateCustCrLineNewLimitUnAutho ", g_modName)
@@ -372,7 +372,7 @@ Exit_Part:
             dt = dbCustomerCreditLine.GetRecord(CustCreditLineNo, pCustNo)
             If dt.Rows.Count > 0 Then
                 If pOption = Enums.EnumClass.AuthoIDEnum.LimitAutho Then
-                    If intPassRej = Enums.EnumClass.TransactionPassRejectEnum.PassTransaction Then
+                    If intPassRej = Enums.EnumClass.TransactionPassRejectEnum.Pass Then
                         If IsDBNull(dt.Rows(0)("UsedAmount")) Then
                             dt.Rows(0)("UsedAmount") = Amount
                         Else
@@ -397,7 +397,7 @@ Exit_Part:
                                 ' 50000 off ShadowUsedAmt. A decrease gives a negative
                                 ' difference.
                                 decAddtionalUsedAmt = Amount - Val(lmtPassRejectRow("OldValue"))
-                                If intPassRej = Enums.EnumClass.TransactionPassRejectEnum.PassTransaction Then
+                                If intPassRej = Enums.EnumClass.TransactionPassRejectEnum.Pass Then
                                     dt.Rows(0)("UsedAmount") = IIf(IsDBNull(dt.Rows(0)("UsedAmount")), 0, dt.Rows(0)("UsedAmount")) + decAddtionalUsedAmt
                                 End If
                                 dt.Rows(0)("ShadowUsedAmt") = IIf(IsDBNull(dt.Rows(0)("ShadowUsedAmt")), 0, dt.Rows(0)("ShadowUsedAmt")) - decAddtionalUsedAmt
@@ -441,7 +441,7 @@ Exit_Part:
             If objBCustCreditLine.GetRecord(pCustCrLineNo, lgCustNo, 0) Then
                 objBCustCreditLine.UsedAmount = objBCustCreditLine.UsedAmount + pAmount
                 objBCustCreditLine.pblToUpdateBankCrLine = True
-                UpdateCustCrLineNewLimitAutho = objBCustCreditLine.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Updatation)
+                UpdateCustCrLineNewLimitAutho = objBCustCreditLine.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update)
             End If
         Catch ex As Exception
             Throw VSTLError(ex, "UpdateCustCrLineNewLimitAutho", g_modName)

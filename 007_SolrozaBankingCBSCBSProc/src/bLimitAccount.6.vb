@@ -62,7 +62,7 @@ Partial Public Class bLimitAccount
                         ' The used amount drops by this limit's Amount only when the customer's
                         ' credit line record is found.
                         objCustCL.UsedAmount = objCustCL.UsedAmount - Amount
-                        Pass = objCustCL.InsertUpdateRecord(EnumClass.DataUpdateEnum.Modified)
+                        Pass = objCustCL.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                     End If
                     objCustCL = Nothing
 
@@ -391,7 +391,7 @@ Partial Public Class bLimitAccount
                         End If
                     End If
 
-                    GenerateStockSchedule = .InsertUpdateRecord(EnumClass.DataUpdateEnum.NewRecord)
+                    GenerateStockSchedule = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                 End With
             Loop While mNewDate <= CDate(mFinYearEnd).AddMonths(1)
             ' True is returned once the loop finishes, whatever the individual inserts returned.

@@ -502,14 +502,14 @@ Public Class bLoanAccountTypePara
         Dim rsCurrency As bCurrency
         Try
             rsBranch = New dLoanAccountTypePara
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.NewDataMode Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 ' New mode always reloads rsMain with type 0 and currency "-1" before adding a
                 ' row. The same reload also happens in edit mode when rsMain is Nothing, for
                 ' example after Dispose.
                 Call GetRecord(0, "-1")
             End If
 
-            If UpdateMode = DataUpdateEnum.NewDataMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)
             Else
@@ -522,13 +522,13 @@ Public Class bLoanAccountTypePara
             ' Change history must be recorded before FillRs runs. RecordChanges compares
             ' rsMain.Rows(0), which still holds the values as loaded, against the properties.
             ' After FillRs the row equals the properties and no change would be logged.
-            If UpdateMode = DataUpdateEnum.EditMode Then RecordChanges()
+            If UpdateMode = DataUpdateEnum.Update Then RecordChanges()
             Call FillRs()
             ' The new-mode history entry below is written after this call returns, whatever it
             ' returned. The result is handed back to the caller unchanged.
             Dim bln As Boolean = rsBranch.InsertUpdateRecord(rsMain)
 
-            If UpdateMode = DataUpdateEnum.NewDataMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 rsCurrency = New bCurrency
                 ' An unknown currency leaves intCurrencyCode at 0, and the new-type history entry
                 ' is logged with currency 0.

@@ -138,7 +138,7 @@ Public Class bLoanChargePattern
 
             If rsMain Is Nothing Then rsMain = New DataTable
 
-            If UpdateMode = EnumClass.DataUpdateEnum.Add Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' Reloading rsMain gives the new row the table's columns. It replaces the empty
                 ' table made above.
                 Me.GetRecord(SrNo, False)

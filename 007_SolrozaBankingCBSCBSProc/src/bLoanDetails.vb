@@ -975,7 +975,7 @@ Public Class bLoanDetails
         Try
             LoanDetails = New dLoanDetails
 
-            If (rsMain Is Nothing) Or (UpdateMode = DataUpdateEnum.InsertData) Then
+            If (rsMain Is Nothing) Or (UpdateMode = DataUpdateEnum.Insert) Then
                 ' GetRecord refills the properties only when a row for Acno exists. On an empty
                 ' result the caller's values are left as set.
                 GetRecord(Acno)
@@ -987,7 +987,7 @@ Public Class bLoanDetails
             ' the current properties, so it must run before FillRs overwrites that row. Only
             ' InstalmentAmount, NumberOfInst, InstallmentType and Principle are compared, so an
             ' edit to other fields alone returns True without saving.
-            If UpdateMode = EnumClass.DataUpdateEnum.UpdateData And AddEdit = EnumClass.AcAddEditEnum.AcEdit Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Update And AddEdit = EnumClass.AcAddEditEnum.Modify Then
                 RecordChanges()
                 ' RecordChanges only ever sets bDataChanged to True. A True left over from an
                 ' earlier call, or from UpdateDisbSchd, lets the save go ahead.
@@ -1024,7 +1024,7 @@ Public Class bLoanDetails
                 RepaySchRs = New dLoanRepaymentsSchedule
                 RepaySch = New bLoanRepaymentsSchedule
 
-                If UpdateMode = DataUpdateEnum.InsertData Then
+                If UpdateMode = DataUpdateEnum.Insert Then
                     ' In insert mode, the next schedule number from the data layer is used for
                     ' every row of this run. In update mode it stays 0.
                     SerialNoforNewInstallment = RepaySchRs.GetNextRepaySchdNo(Acno)
@@ -1079,7 +1079,7 @@ Public Class bLoanDetails
                     If RepaySch.InstalmentType = 0 Then
                         ' UBI loans, and BGB loans being inserted, keep the amounts already in the
                         ' collection.
-                        If Not (basConst.GetBankNature = BankNatureEnum.UBI Or (UpdateMode = DataUpdateEnum.InsertData AndAlso basConst.GetBankNature = BankNatureEnum.BGB)) Then
+                        If Not (basConst.GetBankNature = BankNatureEnum.UBI Or (UpdateMode = DataUpdateEnum.Insert AndAlso basConst.GetBankNature = BankNatureEnum.BGB)) Then
                             RepaySch.Amount = InstalmentAmount
 
                             ' The first instalment keeps its own amount when it equals the first
@@ -1149,7 +1149,7 @@ Public Class bLoanDetails
                     End If
                     ' Rows with any status other than Active or Deleted are skipped.
                     If RepaySch.Status = TransactionStatusEnum.Active Then
-                        If UpdateMode = DataUpdateEnum.UpdateData Then
+                        If UpdateMode = DataUpdateEnum.Update Then
                             ' An existing row is reloaded and then overlaid from the collection.
                             ' Amount goes back to the collection's value, interest and
                             ' PrincipleBreakUp take InstInterest and InstPrinciple, and the last
@@ -1186,7 +1186,7 @@ Public Class bLoanDetails
                                         End If
                                     End If
                                 End With
-                                If RepaySch.InsertUpdateRecord(DataUpdateEnum.UpdateData) = False Then
+                                If RepaySch.InsertUpdateRecord(DataUpdateEnum.Update) = False Then
                                     ' Returns on the first failed write; rows this loop already
                                     ' wrote are not undone here.
                                     Return False
@@ -1194,15 +1194,15 @@ Public Class bLoanDetails
                             Else
                                 ' No stored row with this SerialNo, so the row is inserted with
                                 ' the values prepared above.
-                                If Not RepaySch.InsertUpdateRecord(DataUpdateEnum.InsertData) Then
+                                If Not RepaySch.InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                     Return False
                                 End If
                             End If
-                        ElseIf UpdateMode = DataUpdateEnum.InsertData Then
+                        ElseIf UpdateMode = DataUpdateEnum.Insert Then
                             ' Insert mode records a failure but carries on with the remaining
                             ' rows.
                             RepaySch.RepaySchdNo = SerialNoforNewInstallment
-                            If Not RepaySch.InsertUpdateRecord(DataUpdateEnum.InsertData) Then
+                            If Not RepaySch.InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                 UpdateLoanRepaySch = False
                             End If
                         End If
@@ -1256,7 +1256,7 @@ Public Class bLoanDetails
 
             With Me.myDisbSchdColl
                 For intI = 1 To .Count
-                    If UpdateMode = DataUpdateEnum.UpdateData Then
+                    If UpdateMode = DataUpdateEnum.Update Then
                         bRecFound = myDisbSchd.GetRecord(dblAcNo, .Item(intI).DisbNo, Nothing)
                         ' bDataChanged is reset for each row, so after the loop it reflects only
                         ' the last row.
@@ -1322,10 +1322,10 @@ Public Class bLoanDetails
                                 ' Rows that already existed are written back marked
                                 ' AuthDataUpdated.
                                 myDisbSchd.Authorised = AuthenticationEnum.AuthDataUpdated
-                                Call myDisbSchd.InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                                Call myDisbSchd.InsertUpdateRecord(DataUpdateEnum.Update)
                             Else
                                 myDisbSchd.Authorised = AuthenticationEnum.AuthUnauthorised
-                                Call myDisbSchd.InsertUpdateRecord(DataUpdateEnum.InsertData)
+                                Call myDisbSchd.InsertUpdateRecord(DataUpdateEnum.Insert)
                                 mychangehistory.AddChanges(myDisbSchdColl.Item(intI).BranchCode, _
                                             lngEDID, _
                                              "Disbursementschedule", _
@@ -1352,7 +1352,7 @@ Public Class bLoanDetails
                         myDisbSchd.Operator_Renamed = myDisbSchdColl.Item(intI).Operator_Renamed
                         myDisbSchd.Status = 0
                         myDisbSchd.Authorised = 1
-                        myDisbSchd.InsertUpdateRecord(DataUpdateEnum.InsertData)
+                        myDisbSchd.InsertUpdateRecord(DataUpdateEnum.Insert)
 
                     End If
                 Next
@@ -1441,9 +1441,9 @@ Public Class bLoanDetails
                 Principle = Principle + LoanAmount
                 NumberOfInst = NumberOfInst + LoanInstallment
 
-                bUpdated = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                bUpdated = InsertUpdateRecord(DataUpdateEnum.Update)
                 If bUpdated Then
-                    bUpdated = UpdateLoanRepaySch(DataUpdateEnum.InsertData)
+                    bUpdated = UpdateLoanRepaySch(DataUpdateEnum.Insert)
                 End If
             End If
         Catch ex As Exception
@@ -2284,7 +2284,7 @@ Public Class bLoanDetails
 
                     ' A failed insert marks the result False, but the loop goes on writing later
                     ' rows.
-                    If Not .InsertUpdateRecord(DataUpdateEnum.InsertData) Then
+                    If Not .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                         GenerateNewSchd = False
                     End If
                 Next
@@ -2497,7 +2497,7 @@ Public Class bLoanDetails
                 mvarDailyTrnClass.TDBatchNumber = intBatchNo
                 mvarDailyTrnClass.ScrollID = intScrollID
 
-                mvarDailyTrnClass.InsertUpdateRecord(DataUpdateEnum.InsertData)
+                mvarDailyTrnClass.InsertUpdateRecord(DataUpdateEnum.Insert)
 
             Else     'if transfermode <>0
 
@@ -2535,7 +2535,7 @@ Public Class bLoanDetails
                 Dim rettmp As Boolean = True
 
                 If rettmp = True Then
-                    mvarDailyTrnClass.InsertUpdateRecord(DataUpdateEnum.InsertData)
+                    mvarDailyTrnClass.InsertUpdateRecord(DataUpdateEnum.Insert)
                     '------------------------------------------------------------------------------
                     'Set value in batch parameters
                     '------------------------------------------------------------------------------
@@ -2570,7 +2570,7 @@ Public Class bLoanDetails
                 mvarDailyTrnClass.SystemGenerated = 1
                 mvarDailyTrnClass.TDBatchNumber = intBatchNo
                 mvarDailyTrnClass.ScrollID = intScrollID
-                mvarDailyTrnClass.InsertUpdateRecord(DataUpdateEnum.InsertData)
+                mvarDailyTrnClass.InsertUpdateRecord(DataUpdateEnum.Insert)
 
             End If
 

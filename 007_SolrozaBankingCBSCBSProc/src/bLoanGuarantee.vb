@@ -370,7 +370,7 @@ Public Class bLoanGuarantee
             ' The lookup for key 0 loads the table layout that the data layer returns, and a blank
             ' row is then added to it. FillRs always writes Rows(0), so the added row is the one
             ' filled only when key 0 returns no row.
-            If UpdateMode = DataUpdateEnum.NewDataMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' On a miss this lookup sets message to "Record Not Found", so in new mode message
                 ' is no longer empty after the call.
                 GetRecord(0)

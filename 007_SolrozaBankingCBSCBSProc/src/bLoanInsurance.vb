@@ -157,7 +157,7 @@ Public Class bLoanInsurance
             Dim dLoanInsurance As New Solroza.Banking.CBS.CBSData.dLoanInsurance
             If rsMain Is Nothing Then rsMain = New DataTable
 
-            If UpdateMode = DataUpdateEnum.AddMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' Looking up key 0 gives rsMain the table's columns for NewRow. The added row
                 ' is the one FillRs fills only when this lookup returns no rows. On an empty
                 ' lookup, message is left as "Record Not Found", so rely on the return value

@@ -203,7 +203,7 @@ Public Class bLoanODChargesHistory
                 rsMain = New DataTable
                 GetRecord(0)
             End If
-            If UpdateMode = DataUpdateEnum.enuNewDataMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 Dim RSNewRow As DataRow = rsMain.NewRow
                 rsMain.Rows.Add(RSNewRow)
             End If
@@ -345,7 +345,7 @@ Public Class bLoanODChargesHistory
                 .TrnProcessType = TransProcessEnum.Interest
                 .ValueDate = LastApplyDate
                 If .IsValid Then
-                    If .InsertUpdateRecord(DataUpdateEnum.enuNewDataMode) = True Then
+                    If .InsertUpdateRecord(DataUpdateEnum.Insert) = True Then
                         ' Keeps the scroll and batch numbers from this save so the next voucher
                         ' for the same account reuses them.
                         lngScrollid = .ScrollID

@@ -427,7 +427,7 @@ Public Class bLoanPrecloser
             End If
             ' FillRs writes only row 0, so add mode relies on rsMain having no rows at this point,
             ' as after the GetRecord(0) load above.
-            If UpdateMode = DataUpdateEnum.enmAddNew Then rsMain.Rows.Add(rsMain.NewRow())
+            If UpdateMode = DataUpdateEnum.Insert Then rsMain.Rows.Add(rsMain.NewRow())
             Call FillRs()
             InsertUpdateRecord = dAccBooking.InsertUpdateRecord(rsMain)
             ' The key is read back from row 0 after the save. A new record's Auto is picked up
@@ -505,7 +505,7 @@ Public Class bLoanPrecloser
 
             ' The pending-entry check runs only when adding. When editing, the record being edited
             ' would otherwise be found and block its own update.
-            If InsertUpdateEnum = DataUpdateEnum.enmAddNew Then
+            If InsertUpdateEnum = DataUpdateEnum.Insert Then
                 If CheckAcNoExitsInPrecloser(pAcNo) = True Then
                     IsValidAccount = False
                     Exit Function
@@ -652,7 +652,7 @@ Public Class bLoanPrecloser
                 ' Validation runs only for the first leg. The second leg is posted without a
                 ' separate IsValid call.
                 If .IsValid = True Then
-                    If .InsertUpdateRecord(DataUpdateEnum.enmAddNew) = False Then
+                    If .InsertUpdateRecord(DataUpdateEnum.Insert) = False Then
                         ' Leaving here returns False with nothing posted on the clearing side and
                         ' the booking not released.
                         Exit Function
@@ -678,7 +678,7 @@ Public Class bLoanPrecloser
                     ' The second leg is flagged as not system-generated, whatever the first leg
                     ' carried.
                     .SystemGenerated = 0 'No
-                    .InsertUpdateRecord(DataUpdateEnum.enmAddNew)
+                    .InsertUpdateRecord(DataUpdateEnum.Insert)
                     'BackEntry
                     Dim objLP As New dLoanPreCloser
                     ' The release is recorded against this pre-closure's Auto and the loan-side

@@ -568,21 +568,21 @@ Err_handle:
             ' new row is added to that table. FillRs writes only Rows(0), so no record with
             ' code 0 may exist. If one did, its values would be loaded over the properties the
             ' caller set, and that record would be saved instead.
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Add Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 GetRecord(0)
                 rsMain.Rows.Add(rsMain.NewRow())
             End If
             ' RecordChanges compares rsMain's row, which still holds the stored values, with
             ' the properties. It must therefore run before FillRs copies the properties into
             ' that row. Edit mode also needs a prior GetRecord so that Rows(0) exists.
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Edit Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Update Then
                 RecordChanges()
             End If
             FillRs()
             InsertUpdateRecord = objData.InsertUpdateRecord(rsMain)
             ' Properties are reloaded from the saved row only when the save succeeded.
             If InsertUpdateRecord Then FillProperties()
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Add Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ADDChangeHistory(9999, "LoanRatePatternFixedFloat", "Code", IIf(mvarCode = 0, System.DBNull.Value, mvarCode), "New Code " & IIf(Code = 0, System.DBNull.Value, Code), Code, , CorrectedOpr, CorrectedOpr, 1, CorrectedNode, Code)
             End If
         Catch exp As Exception

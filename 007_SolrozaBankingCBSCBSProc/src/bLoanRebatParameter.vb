@@ -198,14 +198,14 @@ Public Class bLoanRebatParameter
         Dim clsFP As New dLoanRebatParameter
         Try
             clsFP = New dLoanRebatParameter
-            If UpdateMode = DataUpdateEnum.dAdd Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 If rsMain Is Nothing Then
                     rsMain = New DataTable
                 End If
             End If
             ' In add mode GetRecord is called first to reload rsMain from the data layer, and an
             ' empty row is then appended to it.
-            If UpdateMode = DataUpdateEnum.dAdd Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 GetRecord()
                 Dim rNew As DataRow = rsMain.NewRow
                 rsMain.Rows.Add(rNew)

@@ -202,7 +202,7 @@ Public Class bLoanRebate
 		Try
 			Dim mdLoanRebate As New dLoanRebate
 			Dim mNewRow As DataRow
-			If UpdateMode = DataUpdateEnum.InsertMode Then
+			If UpdateMode = DataUpdateEnum.Insert Then
 				' The "where 1=2" filter returns an empty table that still has the column
 				' layout, giving a row to add. GetRecord finds no row here, so the properties
 				' set by the caller are kept.
@@ -287,7 +287,7 @@ Public Class bLoanRebate
 					.TDBatchNumber = mVarTDBatchNumber
 					.ScrollID = mvarScrollId
 				End If
-				If .InsertUpdateRecord(DataUpdateEnum.InsertMode) Then
+				If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
 					' Only captured when no batch was set, so a batch passed in by the caller
 					' is never replaced.
 					If mVarTDBatchNumber = 0 Then

@@ -222,7 +222,7 @@ Public Class bLoanReference
             If IsNothing(rsMain) Then
                 rsMain = New DataTable
             End If
-            If UpdateMode = EnumClass.DataUpdateEnum.RECORD_ADD Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' Used only for its side effect of replacing rsMain with the table that comes
                 ' back. No row matches, so it returns False, leaves ErrorStr holding the
                 ' not-found message, and skips FillProperties, which keeps the values the

@@ -199,7 +199,7 @@ Public Class bLoanReferenceColl : Inherits BusinessCommon : Implements IDisposab
                         objLoanReference.Phone = .Item(lngCnt).Phone
                         objLoanReference.Fax = .Item(lngCnt).Fax
                         objLoanReference.Status = .Item(lngCnt).Status
-                        objLoanReference.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.UpdateData)
+                        objLoanReference.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update)
                         ' Each differing field gets its own history entry holding the old and new
                         ' value, with the record's Auto as the reference.
                         If RecordChanges Then
@@ -230,7 +230,7 @@ Public Class bLoanReferenceColl : Inherits BusinessCommon : Implements IDisposab
                     objLoanReference.Phone = .Item(lngCnt).Phone
                     objLoanReference.Fax = .Item(lngCnt).Fax
                     objLoanReference.Status = .Item(lngCnt).Status
-                    objLoanReference.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.InsertData)
+                    objLoanReference.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert)
                     ' A new record is logged once as a whole rather than field by field.
                     If RecordChanges Then objChangeHist.AddChanges(.Item(lngCnt).BranchCode, lngAuthUserID, "LoanReference", "Status", "New Record", "New Record", "New Record", "LoanReference:" & objLoanReference.RefName, .Item(lngCnt).Auto, 0, strEffDate, lngUserID, 0, 0, 0, DBNull.Value, objLoanReference.AcNo, 0, Enums.EnumClass.AccountOpeningProcessEnum.AdminMails, Nothing)
 

@@ -167,7 +167,7 @@ Public Class bLoanRepaymentSchColl
             fValue = False
 
             ' A delete request returns at once and records no change history.
-            If UpdateMode = DataUpdateEnum.iCBS_FuncDelete Then
+            If UpdateMode = DataUpdateEnum.Delete Then
                 fValue = True
                 GoTo Save_Exit
             End If

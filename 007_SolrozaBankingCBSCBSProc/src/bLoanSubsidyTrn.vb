@@ -342,7 +342,7 @@ Public Class bLoanSubsidyTrn
             End If
             ' FillRs and the Auto read-back both work on row 0. The row added here is the one
             ' written only when the table had no rows before.
-            If UpdateMode = DataUpdateEnum.InsertMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 rsMain.Rows.Add(rsMain.NewRow)
             End If
             Call FillRs()
@@ -420,7 +420,7 @@ Public Class bLoanSubsidyTrn
             End If
             ' The duplicate check runs in insert mode only, so editing the existing
             ' unauthorised entry does not fail on its own row.
-            If InsertUpdateEnum = DataUpdateEnum.InsertMode Then                    'Need to check this in case of Insert only not the update 
+            If InsertUpdateEnum = DataUpdateEnum.Insert Then                    'Need to check this in case of Insert only not the update 
                 ' CheckAcNoExitsInSubsidy writes the error text itself, so no message is added
                 ' here.
                 If Me.CheckAcNoExitsInSubsidy(pAcNo) Then IsValidAccount = False : Exit Function
@@ -538,7 +538,7 @@ Public Class bLoanSubsidyTrn
                 ' Only the credit leg goes through IsValid. If validation fails, nothing is
                 ' posted and the function returns False.
                 If .IsValid = True Then
-                    If .InsertUpdateRecord(DataUpdateEnum.InsertMode) = False Then GenerateTrfForLoanSubsidyTrn = False : Exit Function
+                    If .InsertUpdateRecord(DataUpdateEnum.Insert) = False Then GenerateTrfForLoanSubsidyTrn = False : Exit Function
                     ValueAuto = myDailyTrN.TrnAuto
 
                     ' The same object is reused for the debit leg. Amount, BranchCode,
@@ -559,7 +559,7 @@ Public Class bLoanSubsidyTrn
                     .VoucherType = VoucherTypesEnum.Journal
                     .VoucherTakenFrom = ModuleTypesEnum.LoanSubsidy
                     .SystemGenerated = 0
-                    .InsertUpdateRecord(DataUpdateEnum.InsertMode)
+                    .InsertUpdateRecord(DataUpdateEnum.Insert)
                     Dim mTrfAuto As CBSData.dLoanSubsidyTrn = New CBSData.dLoanSubsidyTrn
                     ' Links this subsidy record's Auto to the credit leg's TrnAuto, with the
                     ' working date that both legs carry.

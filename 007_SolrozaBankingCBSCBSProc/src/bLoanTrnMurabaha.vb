@@ -835,7 +835,7 @@ Public Class bLoanTrnMurabaha
                ' This only matters in update mode. In add mode GetRecord replaces rsMain straight
                ' after. In update mode a new empty table leaves FillRs with no Rows(0) to write.
                If rsMain Is Nothing Then rsMain = New DataTable
-               If UpdateMode = DataUpdateEnum.gAdd Then
+               If UpdateMode = DataUpdateEnum.Insert Then
                    ' Loading account 0 gives rsMain the column layout that NewRow needs, so
                    ' FillRs can write every column by name. This relies on account 0 returning no
                    ' rows. If it returned one, GetRecord would run FillProperties and overwrite

@@ -491,7 +491,7 @@ Public Class bLocker
             ' with the locker columns. It relies on no locker matching key 0/"0"/0. A match would
             ' run FillProperties and overwrite the caller's properties. With no match, the
             ' properties stay as the caller set them, and the appended new row becomes Rows(0).
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Add Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 GetRecord(0, 0, 0, eLockerStatus.eVacant)
                 mWorkingDate = FetchWorkingDate(BranchCode)
                 LockerDate = mWorkingDate
@@ -644,7 +644,7 @@ Public Class bLocker
                     Supervisor = intPrevAuth
                     ' This save runs the full Edit path, including the key register and change
                     ' log, unless CallFromAllotSurrender is already set.
-                    If InsertUpdateRecord(DataUpdateEnum.Edit) Then
+                    If InsertUpdateRecord(DataUpdateEnum.Update) Then
                         If intAuth = 0 Then
                             bLockerKey = New bLockerKey()
                             With bLockerKey
@@ -660,7 +660,7 @@ Public Class bLocker
                                 .Operator_Renamed = intPrevAuth
                                 .Supervisor = intPrevAuth
                                 .Status = bLockerKey.eLockerKeyStatus.eFree
-                                Pass = .InsertUpdateRecord(DataUpdateEnum.Add)
+                                Pass = .InsertUpdateRecord(DataUpdateEnum.Insert)
                             End With
                         Else
                             dLimitHist = New dChangeHistory
@@ -737,7 +737,7 @@ Public Class bLocker
                 ErrorStr = ErrorStr & getBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1040") & "|"
                 Exit Function
             End If
-            If UpdateMode = DataUpdateEnum.Add Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' On Add, both the locker number and the party key must be unused for this branch
                 ' and locker type.
                 If iBranchId > 0 And LockerType <> "" And LockerNumber > 0 Then
@@ -755,7 +755,7 @@ Public Class bLocker
                     End If
                 End If
             End If
-            If UpdateMode = DataUpdateEnum.Edit Then
+            If UpdateMode = DataUpdateEnum.Update Then
                 If iBranchId > 0 And PartyKey > 0 Then
                     If rsMain.Rows.Count <> 0 Then
                         ' On Edit, the party key is checked only when it differs from the stored
@@ -848,7 +848,7 @@ Public Class bLocker
             End If
             ' The save path taken depends on CallFromAllotSurrender as it stands on this instance.
             Status = eLockerStatus.eSurrunderd
-            If InsertUpdateRecord(DataUpdateEnum.Edit) = False Then
+            If InsertUpdateRecord(DataUpdateEnum.Update) = False Then
                 ErrorStr = getBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1050") & "|"
                 Exit Function
             End If
@@ -865,14 +865,14 @@ Public Class bLocker
             If pStatus = eLocFrzUnFrz.eFreez Then
                 If GetRecord(pBranchId, pLockerType, pLockerNo, eLockerStatus.eOccupied) Then
                     Status = eLockerStatus.eFreezed
-                    InsertUpdateRecord(DataUpdateEnum.Edit)
+                    InsertUpdateRecord(DataUpdateEnum.Update)
                 Else
                     ErrorStr = getBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1043") & "|"
                 End If
             Else
                 If GetRecord(pBranchId, pLockerType, pLockerNo, eLockerStatus.eFreezed) Then
                     Status = eLockerStatus.eOccupied
-                    InsertUpdateRecord(DataUpdateEnum.Edit)
+                    InsertUpdateRecord(DataUpdateEnum.Update)
                 Else
                     ErrorStr = "Locker not found" & "|"
                     ErrorStr = getBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1043") & "|"
@@ -917,7 +917,7 @@ Public Class bLocker
                     GenerateLockerPLApprVch(bLockerAccount.AppropriationAmount, bLockerParameter.PLAccountNumber, bLockerParameter.GLAccountNumber, pSupervisor, mWorkingDate, bLockerAccount.RefAcNo)
                     bLockerAccount.Status = bLockerAccount.eLockerAcStatus.eSurrundered
                     bLockerAccount.ClosingDate = mWorkingDate
-                    blnFound = bLockerAccount.InsertUpdateRecord(DataUpdateEnum.Edit)
+                    blnFound = bLockerAccount.InsertUpdateRecord(DataUpdateEnum.Update)
                 Else
                     ErrorStr = getBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1051") & "|"
                     Exit Function
@@ -935,7 +935,7 @@ Public Class bLocker
                     If blnSwapCodeExists Then
                         bLockerKey.Status = bLockerKey.eLockerKeyStatus.eDisContinued
                     End If
-                    blnFound = bLockerKey.InsertUpdateRecord(DataUpdateEnum.Edit)
+                    blnFound = bLockerKey.InsertUpdateRecord(DataUpdateEnum.Update)
                 Else
                     ErrorStr = getBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1052") & "|"
                     Exit Function
@@ -951,7 +951,7 @@ Public Class bLocker
                 Me.Status = eLockerStatus.eSurrunderd
                 Me.SurrAuthorised = 1
                 CallFromAllotSurrender = True
-                blnFound = Me.InsertUpdateRecord(DataUpdateEnum.Edit)
+                blnFound = Me.InsertUpdateRecord(DataUpdateEnum.Update)
                 If blnFound = True Then
                     ' After surrender, a fresh vacant row for the same locker is added through the
                     ' Add path, which reloads rsMain as an empty table. The surrendered row stays
@@ -964,7 +964,7 @@ Public Class bLocker
                     If blnSwapCodeExists = True Then
                         Me.PartyKey = 0
                     End If
-                    blnFound = Me.InsertUpdateRecord(DataUpdateEnum.Add)
+                    blnFound = Me.InsertUpdateRecord(DataUpdateEnum.Insert)
                 Else
                     ErrorStr = getBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1054") & "|"
                     Exit Function
@@ -995,7 +995,7 @@ Public Class bLocker
             Me.Status = eLockerStatus.eOccupied
             Me.SurrOperator = 0
             CallFromAllotSurrender = True
-            If (Me.InsertUpdateRecord(DataUpdateEnum.Edit) = False) Then
+            If (Me.InsertUpdateRecord(DataUpdateEnum.Update) = False) Then
                 ErrorStr = getBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1050") & "|"
                 Exit Function
             End If
@@ -1395,7 +1395,7 @@ Public Class bLocker
             POBO.SystemGenerated = 1
             POBO.OperatorID = pSpr
             POBO.Supervisor = pSpr
-            GenerateLockerPLApprVch = POBO.InsertUpdateRecord(DataUpdateEnum.Add)
+            GenerateLockerPLApprVch = POBO.InsertUpdateRecord(DataUpdateEnum.Insert)
 
             LockerBranchPar = New bLockerBranchParameter
             ' Tax is looked up only when the branch has parameters for this locker type and its
@@ -1437,7 +1437,7 @@ Public Class bLocker
             POBO.Particulars = "Locker Rent Appropriation PL Voucher For A/c " & Acno & "  (" & LockerType & "-" & LockerNumber & ")"
 
             ' The return value reflects the last voucher posted.
-            GenerateLockerPLApprVch = POBO.InsertUpdateRecord(DataUpdateEnum.Add)
+            GenerateLockerPLApprVch = POBO.InsertUpdateRecord(DataUpdateEnum.Insert)
             If lblnServiceTaxVoucher = True Then
                 POBO.ServiceTaxVoucherInfo = ""
                 POBO.Amount = D_Service
@@ -1448,7 +1448,7 @@ Public Class bLocker
                 ' TrnAuto is whatever the preceding PL save left on POBO, so this line must follow
                 ' that save.
                 POBO.Particulars = "Locker Rent Appropriation S.tax Voucher Against Trans# " & POBO.TrnAuto & "  (" & LockerType & "-" & LockerNumber & ")"
-                GenerateLockerPLApprVch = POBO.InsertUpdateRecord(DataUpdateEnum.Add)
+                GenerateLockerPLApprVch = POBO.InsertUpdateRecord(DataUpdateEnum.Insert)
             End If
             Exit Function
         Catch ex As Exception

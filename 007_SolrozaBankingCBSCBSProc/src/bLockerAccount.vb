@@ -516,7 +516,7 @@ Public Class bLockerAccount
             ' returning no rows, which leaves the added row as the only one. GetRecord fills
             ' properties only when a row comes back, so the values the caller set survive this
             ' reload.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.dNewMode Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 GetRecord(0)
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)
@@ -600,7 +600,7 @@ Public Class bLockerAccount
                 Me.LockerType = 0
                 Me.OperationMode = 0
                 Me.Period = 0
-                If Not Me.InsertUpdateRecord(DataUpdateEnum.dNewMode) Then
+                If Not Me.InsertUpdateRecord(DataUpdateEnum.Insert) Then
                     Me.ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1062") & "|"
                     Exit Function
                 End If
@@ -629,7 +629,7 @@ Public Class bLockerAccount
                 .RentPaidDate = pRentPaidDate
                 .RentDueDate = pRentDueDate
                 .AllotAuthorised = 0
-                If Not .InsertUpdateRecord(DataUpdateEnum.dEditMode) Then
+                If Not .InsertUpdateRecord(DataUpdateEnum.Update) Then
                     Me.ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1063") & "|"
                     Exit Function
                 End If
@@ -645,7 +645,7 @@ Public Class bLockerAccount
                     .LockerAccount = Acno
                     .LockerDate = ldate
                     .Status = bLockerKey.eLockerKeyStatus.eGivenToParty
-                    If Not .InsertUpdateRecord(DataUpdateEnum.dEditMode) Then
+                    If Not .InsertUpdateRecord(DataUpdateEnum.Update) Then
                         Me.ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1064") & "|"
                         Exit Function
                     End If
@@ -671,7 +671,7 @@ Public Class bLockerAccount
             Else
                 Me.ExpiryDate = pExpiryDate
             End If
-            If Not Me.InsertUpdateRecord(DataUpdateEnum.dEditMode) Then
+            If Not Me.InsertUpdateRecord(DataUpdateEnum.Update) Then
                 Me.ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1064") & "|"
                 Exit Function
             End If
@@ -709,7 +709,7 @@ Public Class bLockerAccount
                 .AllotSupervisor = pSupervisor
                 .AllotAuthorised = 1
                 .CallFromAllotSurrender = True
-                If .InsertUpdateRecord(DataUpdateEnum.dEditMode) Then
+                If .InsertUpdateRecord(DataUpdateEnum.Update) Then
                     PassLockerAllotment = True
                 End If
             End With
@@ -745,7 +745,7 @@ Public Class bLockerAccount
                 .RentDueDate = System.DBNull.Value
                 .CallFromAllotSurrender = True
                 ' A failed locker save returns False and puts no message in ErrorStr.
-                If Not .InsertUpdateRecord(DataUpdateEnum.dEditMode) Then
+                If Not .InsertUpdateRecord(DataUpdateEnum.Update) Then
                     Exit Function
                 End If
             End With
@@ -758,7 +758,7 @@ Public Class bLockerAccount
             Me.DueDate = System.DBNull.Value
             Me.RentPaidDate = System.DBNull.Value
             Me.Status = eLockerAcStatus.eOperative
-            If Not Me.InsertUpdateRecord(DataUpdateEnum.dEditMode) Then
+            If Not Me.InsertUpdateRecord(DataUpdateEnum.Update) Then
                 Me.ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1067") & "|"
                 Exit Function
             End If
@@ -899,7 +899,7 @@ Public Class bLockerAccount
                             ' those left by the previous insert.
                             mdailyTransData.TDBatchNumber = LastTdBatchNumber
                             mdailyTransData.ScrollID = LastScrollId
-                            mdailyTransData.InsertUpdateRecord(DataUpdateEnum.dNewMode)
+                            mdailyTransData.InsertUpdateRecord(DataUpdateEnum.Insert)
                             LastTdBatchNumber = mdailyTransData.TDBatchNumber
                             LastScrollId = mdailyTransData.ScrollID
                             ' The debit leg reuses the same object, so amount, branch, dates,
@@ -909,7 +909,7 @@ Public Class bLockerAccount
                             mdailyTransData.CrDr = TransactionNatureEnum.Debit
                             mdailyTransData.TrnType = 3
                             mdailyTransData.Particulars = "Locker Rent S.tax Voucher on Appropriation  Amount Transfer From Rent GL A/c "
-                            mdailyTransData.InsertUpdateRecord(DataUpdateEnum.dNewMode)
+                            mdailyTransData.InsertUpdateRecord(DataUpdateEnum.Insert)
                         End If
 
                     End If
@@ -954,14 +954,14 @@ Public Class bLockerAccount
                                 ' Both legs depend on this check; the debit leg is posted without
                                 ' checking again.
                                 If mdailyTransData.IsValid Then
-                                    mdailyTransData.InsertUpdateRecord(DataUpdateEnum.dNewMode)
+                                    mdailyTransData.InsertUpdateRecord(DataUpdateEnum.Insert)
                                     LastTdBatchNumber = mdailyTransData.TDBatchNumber
                                     LastScrollId = mdailyTransData.ScrollID
                                     mdailyTransData.AcNo = Pl_acno
                                     mdailyTransData.CrDr = TransactionNatureEnum.Debit
                                     mdailyTransData.TrnType = 3
                                     mdailyTransData.Particulars = "Locker Rent S.tax Voucher on Appropriation Amount for " & SbRenwListDr("LockerType") & " - " & SbRenwListDr("LockerNumber") & " From A/c " & SbRenwListDr("RefAcNo")
-                                    mdailyTransData.InsertUpdateRecord(DataUpdateEnum.dNewMode)
+                                    mdailyTransData.InsertUpdateRecord(DataUpdateEnum.Insert)
                                 End If
                             End If
                         End If

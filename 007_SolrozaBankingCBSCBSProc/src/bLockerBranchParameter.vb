@@ -369,7 +369,7 @@ Public Class bLockerBranchParameter
         Dim SplitStr, str As Object
         Try
             dL = New CBSData.dLockerBranchParameter
-            If UpdateMode = EnumClass.DataUpdateEnum.msqAddLockerHistory Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' LockerBrPara is read only in bulk mode. It is split into records on "|".
                 SplitStr = Split(LockerBrPara, "|")
                 ' The loop stops one short of the last "|" piece, so every record must end with
@@ -435,7 +435,7 @@ Public Class bLockerBranchParameter
                 ' RecordChanges has to come before FillRs. It reads the old values from the loaded
                 ' row, and FillRs overwrites that row with the property values. In any other mode
                 ' than edit, no history is written.
-                If AddEdit = EnumClass.AcAddEditEnum.msqEdit Then RecordChanges()
+                If AddEdit = EnumClass.AcAddEditEnum.Modify Then RecordChanges()
                 ' Precondition: rsMain must already hold at least one row, as GetRecord leaves it
                 ' when a record is found. Otherwise Rows(0) throws.
                 FillRs()

@@ -198,7 +198,7 @@ Public Class bLockerBranchSubPara
         Dim MAINDB As CBSData.dLockerBranchSUBPara = Nothing
         Try
             MAINDB = New CBSData.dLockerBranchSUBPara()
-            If RSMAIN Is Nothing Or UPDATEMODE = Enums.EnumClass.DataUpdateEnum.eInsertMode Then
+            If RSMAIN Is Nothing Or UPDATEMODE = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' Looks up key 0/""/0 only to get a fresh RSMAIN to append the new row to. FILLRS
                 ' writes row 0, so the added row is the one saved only when this lookup returns no
                 ' rows; a found row would also overwrite the properties through FILLPROPERTIES.
@@ -207,17 +207,17 @@ Public Class bLockerBranchSubPara
                 RSMAIN.Rows.Add(DR)
             End If
             If Not RSMAIN Is Nothing Then
-                If UPDATEMODE = Enums.EnumClass.DataUpdateEnum.eUpdateMode Then
+                If UPDATEMODE = Enums.EnumClass.DataUpdateEnum.Update Then
                     ' Update asked for but nothing is loaded, so fall back to an insert with a new
                     ' empty row.
                     If RSMAIN.Rows.Count = 0 Then
-                        UPDATEMODE = Enums.EnumClass.DataUpdateEnum.eInsertMode
+                        UPDATEMODE = Enums.EnumClass.DataUpdateEnum.Insert
                         DR = RSMAIN.NewRow()
                         RSMAIN.Rows.Add(DR)
                     End If
                 End If
             End If
-            If UPDATEMODE = Enums.EnumClass.DataUpdateEnum.eUpdateMode Then
+            If UPDATEMODE = Enums.EnumClass.DataUpdateEnum.Update Then
             End If
             FILLRS()
             INSERTUPDATERECORD = MAINDB.InsertUpdateRecord(RSMAIN)

@@ -224,7 +224,7 @@ Public Class bLockerKey
         Try
             db = New CBSData.dLockerKey
             'INSERT MODE
-            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.eInsertMode Then
+            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' Fetches with key 0/0/"" only to obtain a table to add the new row to. FillRs
                 ' fills row 0, so this relies on that lookup finding no rows; if it found one,
                 ' FillProperties would also overwrite the caller's values.

@@ -191,7 +191,7 @@ Public Class bLockerOperation : Inherits BusinessCommon
         If IsValid() = False Then Exit Function
         Try
             objData = New Solroza.Banking.CBS.CBSData.dLockerOperation
-            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.AddDataMode Then
+            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 GetRecord(0)
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)

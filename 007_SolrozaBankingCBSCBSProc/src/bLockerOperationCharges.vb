@@ -422,7 +422,7 @@ Public Class bLockerOperationCharges
             objTrn = New dLockerOperationCharges
             ' With no table loaded, or in insert mode, GetRecord(0) loads rsMain and a new row is
             ' added. FillRs always writes row 0, so this relies on that load returning no rows.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.InsertDataMode Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 GetRecord(0)
                 mRow = rsMain.NewRow
                 rsMain.Rows.Add(mRow)
@@ -475,7 +475,7 @@ Public Class bLockerOperationCharges
             AuthoNode = pAuthoNode
             ' This save calls GenerateChargesVouchers(True) again, so the voucher checks rerun
             ' after posting.
-            InsertUpdateRecord(DataUpdateEnum.UpdateDataMode)
+            InsertUpdateRecord(DataUpdateEnum.Update)
             PassLockerCharges = True
         Catch ex As System.Exception
             Throw VSTLError(ex, "PassLockerCharges", g_modName)
@@ -579,7 +579,7 @@ Public Class bLockerOperationCharges
                     End If
 
                     If mIsWinTransaction = True Then
-                        .InsertUpdateRecord(DataUpdateEnum.InsertDataMode)
+                        .InsertUpdateRecord(DataUpdateEnum.Insert)
                         ' The DailyTrn fields come from the income-account credit voucher just
                         ' inserted. FillRs saves them with the charge record, which links the
                         ' charge to that voucher.
@@ -620,7 +620,7 @@ Public Class bLockerOperationCharges
                             End If
                         End If
                         If mIsWinTransaction = True Then
-                            .InsertUpdateRecord(DataUpdateEnum.InsertDataMode)
+                            .InsertUpdateRecord(DataUpdateEnum.Insert)
                             Exit Do
                         End If
                     Else
@@ -664,7 +664,7 @@ Public Class bLockerOperationCharges
                 .PLAcNo = mChargesPlAcNo
                 .BranchCode = BranchCode
                 .CollectedAmount = 0
-                Return .InsertUpdateRecord(DataUpdateEnum.InsertDataMode)
+                Return .InsertUpdateRecord(DataUpdateEnum.Insert)
             End With
         Catch ex As Exception
             Throw VSTLError(ex, "AddRecToPendingCharges", g_modName)

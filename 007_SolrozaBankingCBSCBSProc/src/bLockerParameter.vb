@@ -244,14 +244,14 @@ Public Class bLockerParameter
         Try
             objData = New CBSData.dLockerParameter
             '************ Load the Record in case of update/delete ****************
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Edited Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Update Then
                 Me.GetRecord()
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)
             End If
 
             '***************** Record the changes if record is to be updated **********************
-            If Me.AddEdit = AcAddEditEnum.ModifyRecord Then
+            If Me.AddEdit = AcAddEditEnum.Modify Then
                 ' Must run before FillRs. It reads the old values from rsMain.Rows(0), and
                 ' FillRs overwrites that row with the property values, so afterwards no
                 ' difference would be found.
@@ -262,7 +262,7 @@ Public Class bLockerParameter
             ' A False result from the data layer returns False without raising, and no history
             ' entry is written.
             If objData.InsertUpdateRecord(rsMain) Then
-                If UpdateMode = DataUpdateEnum.Edited Then
+                If UpdateMode = DataUpdateEnum.Update Then
                     ' A zero branch code is replaced by 9999 before the history entry, and the
                     ' field keeps that value after the call.
                     If Me.CorrectedBranchCode = 0 Then Me.CorrectedBranchCode = 9999

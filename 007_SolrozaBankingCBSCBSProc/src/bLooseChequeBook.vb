@@ -238,7 +238,7 @@ Public Class bLooseChequeBook
             pData = New dLooseChequeBook
             ' Loading key 0 gives a table with the right columns. FillRs always writes Rows(0), so
             ' the added row is only the one filled when that load returns no rows.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.NewRow Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 Call GetRecord(0)
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)

@@ -222,7 +222,7 @@ Public Class bLooseChequeQueue
             ' The new-record path reuses GetRecord(0) to get a table with the right columns.
             ' FillRs fills Rows(0), so this path relies on that table having no rows. With no
             ' rows, FillProperties is skipped and the values set by the caller are kept.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.duInsertUpdate Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.InsertUpdate Then
                 GetRecord(0)
                 ' This replaces any EntryDate set by the caller, and BranchCode must already be
                 ' set because the working date is looked up for that branch.

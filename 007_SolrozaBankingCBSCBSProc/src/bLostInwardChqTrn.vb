@@ -333,7 +333,7 @@ Public Class bLostInwardChqTrn
             objData = New Solroza.Banking.CBS.CBSData.dLostInwardChqTrn
             ' Or does not short-circuit, but both sides are safe to evaluate even when rsMain is
             ' Nothing.
-            If (rsMain Is Nothing) Or (UpdateMode = DataUpdateEnum.Insert_Only) Then
+            If (rsMain Is Nothing) Or (UpdateMode = DataUpdateEnum.Insert) Then
                 ' For an insert, the table is reloaded through GetRecord(0) to get one with the
                 ' record's columns. The row added below is the one FillRs writes when that table
                 ' comes back empty, because FillRs always fills Rows(0).

@@ -260,7 +260,7 @@ Public Class bLotMaster
             ' In insert mode, or with no table loaded, this loads by key with Auto 0 to get a
             ' table and appends a new row. FillRs writes row 0, so the new row is the one written
             ' only when that lookup returns no rows.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.enuInsertMode Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 GetRecord(BranchCode, LotDate, ClgType, 0)
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)
@@ -455,7 +455,7 @@ Public Class bLotMaster
                                         .VoucherType = VoucherTypesEnum.Lot_Received
                                         .Particulars = "Lots Received"
                                         .VoucherTakenFrom = ModuleTypesEnum.modLotMaster
-                                        lgResult = .InsertUpdateRecord(DataUpdateEnum.enuInsertMode)
+                                        lgResult = .InsertUpdateRecord(DataUpdateEnum.Insert)
 
                                         intTrnAuto = .TrnAuto
                                         ' The same bDailyTransactions object carries both legs.
@@ -478,7 +478,7 @@ Public Class bLotMaster
                                         .VoucherType = VoucherTypesEnum.Lot_Received
                                         .Particulars = "Lots Received"
                                         .VoucherTakenFrom = ModuleTypesEnum.modLotMaster
-                                        lgResult = .InsertUpdateRecord(DataUpdateEnum.enuInsertMode)
+                                        lgResult = .InsertUpdateRecord(DataUpdateEnum.Insert)
 
                                     End With
                                     blnIsAmtPosted = True
@@ -760,7 +760,7 @@ Public Class bLotMaster
                                     .VoucherTakenFrom = ModuleTypesEnum.modLotMaster
                                     .TrnProcessType = TransProcessEnum.INWARDS
                                     .Particulars = "Lots Merged Against Branch:" & MyBranch_AmtColl(i).cBranchId & ",Clearging Type:" & pIntClgType
-                                    lgResult = .InsertUpdateRecord(DataUpdateEnum.enuInsertMode)
+                                    lgResult = .InsertUpdateRecord(DataUpdateEnum.Insert)
                                     ' ScrollID is cleared before the credit leg is filled on the
                                     ' same object.
                                     .ScrollID = 0
@@ -779,7 +779,7 @@ Public Class bLotMaster
                                     .VoucherTakenFrom = ModuleTypesEnum.modLotMaster
                                     .TrnProcessType = TransProcessEnum.INWARDS
                                     .Particulars = "Lots Merged Against Branch:" & MyBranch_AmtColl(i).cBranchId & ",Clearging Type:" & pIntClgType
-                                    lgResult = .InsertUpdateRecord(DataUpdateEnum.enuInsertMode)
+                                    lgResult = .InsertUpdateRecord(DataUpdateEnum.Insert)
 
                                 End With
                             Next i
@@ -905,7 +905,7 @@ Public Class bLotMaster
                                         .VoucherType = VoucherTypesEnum.LotSend
                                         .VoucherTakenFrom = ModuleTypesEnum.modLotMaster
                                         .TrnProcessType = TransProcessEnum.INWARDS
-                                        lgResult = .InsertUpdateRecord(DataUpdateEnum.enuInsertMode)
+                                        lgResult = .InsertUpdateRecord(DataUpdateEnum.Insert)
                                         ' The event is raised synchronously after each leg and
                                         ' before SaveAll, so messages go out even if SaveAll later
                                         ' fails. The message text gets the clearing type, amount
@@ -930,7 +930,7 @@ Public Class bLotMaster
                                         .VoucherType = VoucherTypesEnum.LotSend
                                         .VoucherTakenFrom = ModuleTypesEnum.modLotMaster
                                         .TrnProcessType = TransProcessEnum.INWARDS
-                                        lgResult = .InsertUpdateRecord(DataUpdateEnum.enuInsertMode)
+                                        lgResult = .InsertUpdateRecord(DataUpdateEnum.Insert)
                                         RaiseEvent NotifyEventMsg(String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg1072"), i, .Amount, .TrnAuto))
                                     End With
                                 End If

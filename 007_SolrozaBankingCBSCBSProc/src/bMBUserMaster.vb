@@ -291,12 +291,12 @@ Public Class bMBUserMaster
         Dim objFunctions As General.oldFunctions
         Try
             objData = New CBSData.dMBUserMaster
-            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.InsertMode Then
+            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 Call GetRecord(0)
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)
             End If
-            If UpdateMode = EnumClass.DataUpdateEnum.UpdateMode And Not Pin = "" Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Update And Not Pin = "" Then
                 objFunctions = New General.oldFunctions
                 strOldPin = IIf(IsDBNull(rsMain.Rows(0)("Pin")), "", rsMain.Rows(0)("Pin"))
                 strNewPin = objFunctions.Encrypt3Des(Pin, General.oldFunctions.eSoftware.software_MBankingPin)

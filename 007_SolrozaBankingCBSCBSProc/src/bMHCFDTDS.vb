@@ -143,7 +143,7 @@ Public Class bMHCFDTDS : Inherits BusinessCommon
 				' Insertion reloads rsMain with GetRecord(0) so the new row gets the table's
 				' columns; if code 0 exists, its values replace the caller's Code, Rate and Amount
 				' before the row is added.
-				If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.InsertionMode Then
+				If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Insert Then
 					GetRecord(0)
 					dr = rsMain.NewRow()
 					rsMain.Rows.Add(dr)
@@ -155,7 +155,7 @@ Public Class bMHCFDTDS : Inherits BusinessCommon
 				
 				' RecordChanges must run before FillRs, because it compares the stored row with
 				' the properties; after FillRs they match and nothing would be logged.
-				If UpdateMode = EnumClass.DataUpdateEnum.EditMode Then
+				If UpdateMode = EnumClass.DataUpdateEnum.Update Then
 					'--- Records the changes into the History file.
 					RecordChanges()
 				End If
@@ -169,7 +169,7 @@ Public Class bMHCFDTDS : Inherits BusinessCommon
 				' it now stands in rsMain.
 				FillProperties()
 				
-				If UpdateMode = EnumClass.DataUpdateEnum.InsertionMode Then
+				If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
 					' A branch code of 0 becomes 9999 for the history entry, and the public field
 					' keeps 9999 afterwards.
 					If CorrectedBranchCode = 0 Then

@@ -189,7 +189,7 @@ Public Class bMICRTransactionCode
 			
 			' Or does not short-circuit, so UpdateMode is checked even when rsMain is Nothing.
 			' Nothing is dereferenced on this line, so that is harmless.
-			If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.InsertMode Then
+			If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
 				' Loading the table for key 0 gives NewRow the MICRTransactionCode column layout.
 				Call GetRecord(0)
 				dr = rsMain.NewRow

@@ -159,7 +159,7 @@ Public Class bMarkAcCloseParameter
         Try
 
             If IsNothing(rsMain) Then rsMain = New DataTable
-            If UpdateMode = DataUpdateEnum.enuDataAdd Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' Account type 0 with no currency is loaded only to get the column layout for
                 ' NewRow. FillRs fills Rows(0), so the new row is filled only when this lookup
                 ' returns no rows.
@@ -169,7 +169,7 @@ Public Class bMarkAcCloseParameter
             ' RecordChanges must run before FillRs. It compares the stored row (old values) with
             ' the properties (new values). After FillRs they would match, and nothing would be
             ' logged.
-            If UpdateMode = DataUpdateEnum.enuDataUpdate Then
+            If UpdateMode = DataUpdateEnum.Update Then
                 RecordChanges()
             End If
             FillRs()
@@ -179,7 +179,7 @@ Public Class bMarkAcCloseParameter
                 FillProperties()
 
             End If
-            If UpdateMode = DataUpdateEnum.enuDataAdd Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 Dim objCurrency As New bCurrency
 
                 ' The numeric currency code stays 0 when the currency is not found.

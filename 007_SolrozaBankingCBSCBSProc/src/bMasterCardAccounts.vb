@@ -132,7 +132,7 @@ Public Class bMasterCardAccounts
     Public Function InsertUpdateRecord(ByRef UpdateMode As EnumClass.DataUpdateEnum) As Boolean
         Try
             Dim clsdmastercardaccounts As New dMasterCardAccounts
-            If UpdateMode = EnumClass.DataUpdateEnum.AddMode Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 If rsMain Is Nothing Then rsMain = New DataTable
                 ' The lookup on "" reloads rsMain to get the table columns before a row is added.
                 ' It also replaces the table created just above.

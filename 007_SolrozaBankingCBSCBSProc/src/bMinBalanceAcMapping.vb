@@ -132,8 +132,8 @@ Public Class bMinBalanceAcMapping
         Try
             ' FillRs uses Rows(0), so a new mapping lands in the added row only when GetRecord(0)
             ' returns no rows.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.NewData Then GetRecord(0)
-            If UpdateMode = DataUpdateEnum.NewData Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then GetRecord(0)
+            If UpdateMode = DataUpdateEnum.Insert Then
                 dr = rsMain.NewRow()
                 rsMain.Rows.Add(dr)
             Else
@@ -143,7 +143,7 @@ Public Class bMinBalanceAcMapping
             ' History is recorded only for CurrentData. Any other mode that is not NewData saves
             ' without a trail. It must run before FillRs, which overwrites the stored values it
             ' compares against.
-            If UpdateMode = DataUpdateEnum.CurrentData Then
+            If UpdateMode = DataUpdateEnum.Update Then
                 RecordChanges()
             End If
             FillRs()
@@ -152,7 +152,7 @@ Public Class bMinBalanceAcMapping
             ' the data layer assigned.
             FillProperties()
 
-            If UpdateMode = DataUpdateEnum.NewData Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 Call ADDChangeHistory(9999, "MinBalanceAcTypeMapping", "Auto", Auto, "New Auto " & Auto, Auto, 0, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, Auto, 0, Nothing, Nothing, 0)
             End If
         Catch ex As Exception

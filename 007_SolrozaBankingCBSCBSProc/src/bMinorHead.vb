@@ -108,7 +108,7 @@ Public Class bMinorHead
 				Call GetRecord(0)
 			End If
 			
-			If UpdateMode = Enums.EnumClass.DataUpdateEnum.InsertMode Then
+			If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
 				Dim dr As DataRow
 				dr = rsMain.NewRow
 			End If

@@ -383,7 +383,7 @@ Public Class bMisFrequency
             ' none is. If the loaded table is empty, FillRs fails on Rows(0) and the error is
             ' rethrown.
             If rsMain Is Nothing Then GetRecord()
-            If UpdateMode = EnumClass.DataUpdateEnum.Data_Insert Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' Insert mode always reloads, so any edits held in the cached table are
                 ' dropped. When nothing is stored yet, the added row becomes Rows(0), which is
                 ' the row FillRs fills.

@@ -326,7 +326,7 @@ Partial Public Class bMobile
             ' With no table loaded yet, the save is an insert whatever UpdateMode says. Otherwise
             ' it writes back into the row GetRecord loaded, so GetRecord must have found a row
             ' first. On an empty table FillRs fails at Rows(0).
-            If rsMain Is Nothing Or UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.AddOnly Then
+            If rsMain Is Nothing Or UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' GetRecord(0) is called for the table it leaves in rsMain, which gives the new
                 ' row its columns. FillRs writes to Rows(0), so the added row is the one it fills
                 ' only when this lookup returns no rows.

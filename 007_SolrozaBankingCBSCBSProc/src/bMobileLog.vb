@@ -215,7 +215,7 @@ Public Class bMobileLog
             objData = New dMobileLog(UseMobileServer)
             ' A new row is needed when nothing has been loaded or the caller asks for an insert.
             ' GetRecord(0) reloads rsMain so NewRow gets that table's column layout.
-            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.InsertMode Then
+            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 'NEED A NEW RECORD SET
                 GetRecord(0)
                 dr = rsMain.NewRow()

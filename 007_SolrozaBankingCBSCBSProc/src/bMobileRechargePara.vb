@@ -70,7 +70,7 @@ Public Class bMobileRechargePara
     Public Function InsertUpdateRecord(ByRef UpdateMode As Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum) As Boolean
         Try
             Dim objData As New CBSData.dMobileRechargePara
-            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.NewMode Then
+            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' The empty currency code is used only to load the column layout for the new row.
                 GetRecord("")

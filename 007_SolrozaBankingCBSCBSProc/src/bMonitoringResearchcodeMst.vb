@@ -140,7 +140,7 @@ Public Class bMonitoringResearchcodeMst
         Try
             ' Outside insert mode a record must already be loaded by GetRecord, or FillRs fails on
             ' a missing table.
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.InsertMode Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
 
                 If rsMain Is Nothing Then
                     rsMain = New DataTable
@@ -150,7 +150,7 @@ Public Class bMonitoringResearchcodeMst
             ' GetRecord(0, 0) replaces rsMain with the data layer result, and the 0 alpha code
             ' arrives as the string "0". If that finds no row, ErrorStr is set even though the
             ' insert may then succeed.
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.InsertMode Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 'NEED A NEW RECORD SET
 
                 GetRecord(0, 0)

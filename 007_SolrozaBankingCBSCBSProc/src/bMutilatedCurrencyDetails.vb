@@ -185,7 +185,7 @@ Public Class bMutilatedCurrencyDetails
         Try
             rsData = New dMutilatedCurrencyDetails
             If IsNothing(rsMain) Then rsMain = New DataTable
-            If UpdateMode = EnumClass.DataUpdateEnum.DataAdd Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' Reloads rsMain with key 0 so the new row takes the stored table's columns. The
                 ' return value is ignored, and ErrorStr is left as "Record not found" when no row
                 ' matches. FillRs writes Rows(0), so the added row is the one filled only when

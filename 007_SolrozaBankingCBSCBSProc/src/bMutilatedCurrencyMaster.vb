@@ -387,7 +387,7 @@ Public Class bMutilatedCurrencyMaster
         Try
             rsData = New dMutilatedCurrencyMaster
             If IsNothing(rsMain) Then rsMain = New DataTable
-            If UpdateMode = EnumClass.DataUpdateEnum.DataAdd Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' Reloads rsMain with key 0 so the new row takes the stored table's columns. The
                 ' return value is ignored, and ErrorStr is left as "Record not found" when no row
                 ' matches. FillRs writes Rows(0), so the added row is the one filled only when

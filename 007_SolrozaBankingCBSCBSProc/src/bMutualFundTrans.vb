@@ -359,10 +359,10 @@ Public Class bMutualFundTrans
         Try
             rsData = New dMutualFundTrans
             ''If rsMain is Nothing, Recreate Structure
-            If UpdateMode = EnumClass.DataUpdateEnum.Add And rsMain Is Nothing Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert And rsMain Is Nothing Then
                 rsMain = New DataTable
             End If
-            If UpdateMode = EnumClass.DataUpdateEnum.Add Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' For a new row this reloads with Auto 0 only to get the table's columns, and
                 ' relies on that call finding no row. The row added next must be Rows(0), because
                 ' FillRs and FillProperties only ever touch Rows(0).

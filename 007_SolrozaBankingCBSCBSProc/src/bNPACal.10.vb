@@ -68,9 +68,9 @@ Partial Public Class bNpaCal
                     .AuthorisationNode = pNode
                     .TrnProcessType = TransProcessEnum.DayEndProcess
                     .CurrencyAmount = .Amount
-                    .SystemGenerated = EnumYesNo.Yes
+                    .SystemGenerated = YesNoEnum.Yes
 
-                    If .InsertUpdateRecord(DataUpdateEnum.NewRecord) = True Then
+                    If .InsertUpdateRecord(DataUpdateEnum.Insert) = True Then
                         ' The second leg reuses the same object, so it keeps the amount, date,
                         ' branch, particulars and operator fields of the first leg. Only the
                         ' account, side, account type and process type are reset. This makes both
@@ -82,7 +82,7 @@ Partial Public Class bNpaCal
                         End If
                         .AcType = GetAcType(.AcNo)
                         .TrnProcessType = TransProcessEnum.DayEndProcess
-                        If .InsertUpdateRecord(DataUpdateEnum.NewRecord) = True Then
+                        If .InsertUpdateRecord(DataUpdateEnum.Insert) = True Then
 
                         End If
                     End If
@@ -116,8 +116,8 @@ Partial Public Class bNpaCal
                     .AuthorisationNode = pNode
                     .TrnProcessType = TransProcessEnum.DayEndProcess
                     .CurrencyAmount = .Amount
-                    .SystemGenerated = EnumYesNo.Yes
-                    If .InsertUpdateRecord(DataUpdateEnum.NewRecord) = True Then
+                    .SystemGenerated = YesNoEnum.Yes
+                    If .InsertUpdateRecord(DataUpdateEnum.Insert) = True Then
                         .AcNo = NpaPrincipalDrAc
                         .CrDr = 6
                         If pIsRevVch = True Then
@@ -125,7 +125,7 @@ Partial Public Class bNpaCal
                         End If
                         .AcType = GetAcType(.AcNo)
                         .TrnProcessType = TransProcessEnum.DayEndProcess
-                        If .InsertUpdateRecord(DataUpdateEnum.NewRecord) = True Then
+                        If .InsertUpdateRecord(DataUpdateEnum.Insert) = True Then
 
                         End If
                     End If
@@ -236,7 +236,7 @@ Partial Public Class bNpaCal
                     ' after the insert.
                     .IsNewAcOpenedAuthorisedDirectly = True
                     .CurrencyCode = pCurrencyCode
-                    If .InsertUpdateRecord(DataUpdateEnum.NewRecord) = True Then
+                    If .InsertUpdateRecord(DataUpdateEnum.Insert) = True Then
                         GetNPAInterestCrAc = mAc
                         GoTo ExitProc
                     End If
@@ -303,12 +303,12 @@ ExitProc:
                     .Supervisor = pOpr
                     .EntryNode = pEntryNode
                     .AuthorisationNode = pEntryNode
-                    .Authorised = EnumYesNo.Yes
+                    .Authorised = YesNoEnum.Yes
                     .TrnProcessType = TransProcessEnum.DayEndProcess
                     .CurrencyAmount = .Amount
                     .CurrencyRate = 1
 
-                    If .InsertUpdateRecord(DataUpdateEnum.NewRecord) Then
+                    If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
 
                         ' The party debit is posted first. The payable debit and receivable credit
                         ' legs are each added only when their account is configured, and their
@@ -326,7 +326,7 @@ ExitProc:
                                 .Particulars = "Application for Ind7 Int Payable A/c Against Party A/c# " & pAcno
                                 .Amount = pIntInd7Amt
                                 .TrnProcessType = TransProcessEnum.DayEndProcess
-                                .InsertUpdateRecord(DataUpdateEnum.NewRecord)
+                                .InsertUpdateRecord(DataUpdateEnum.Insert)
                             End If
                             If overdraftId > 0 Then
                                 .AcNo = overdraftId
@@ -336,7 +336,7 @@ ExitProc:
                                 .Amount = pIntInd7Amt
                                 .TrnProcessType = TransProcessEnum.DayEndProcess
                                 .Particulars = "Application for Ind7 Int Receivable A/c Against Party A/c# " & pAcno
-                                .InsertUpdateRecord(DataUpdateEnum.NewRecord)
+                                .InsertUpdateRecord(DataUpdateEnum.Insert)
                             End If
                         End If
                         Return True
@@ -449,15 +449,15 @@ ExitProc:
                         .AuthorisationNode = pNode
                         .TrnProcessType = TransProcessEnum.DayEndProcess
                         .CurrencyAmount = .Amount
-                        .SystemGenerated = EnumYesNo.Yes
+                        .SystemGenerated = YesNoEnum.Yes
 
-                        If .InsertUpdateRecord(DataUpdateEnum.NewRecord) Then
+                        If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                             .AcNo = NpaIntProvDrAc
                             .CrDr = TransactionNatureEnum.Debit
                             If IsReversed = 1 Then .CrDr = TransactionNatureEnum.Credit
                             .AcType = GetAcType(.AcNo)
                             .TrnProcessType = TransProcessEnum.DayEndProcess
-                            If .InsertUpdateRecord(DataUpdateEnum.NewRecord) Then
+                            If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                 ' The row is marked as posted only after both legs are inserted. A
                                 ' row whose legs are not both inserted is left unmarked here.
                                 oNpaCal.UpdateStatusWhileProvVchGen(Autoinc, pWorkingDate, IsReversed, NpaNature)
@@ -491,14 +491,14 @@ ExitProc:
                         .AuthorisationNode = pNode
                         .TrnProcessType = TransProcessEnum.DayEndProcess
                         .CurrencyAmount = .Amount
-                        .SystemGenerated = EnumYesNo.Yes
-                        If .InsertUpdateRecord(DataUpdateEnum.NewRecord) = True Then
+                        .SystemGenerated = YesNoEnum.Yes
+                        If .InsertUpdateRecord(DataUpdateEnum.Insert) = True Then
                             .AcNo = NpaPrincipalDrAc
                             .CrDr = TransactionNatureEnum.Debit
                             If IsReversed = 1 Then .CrDr = TransactionNatureEnum.Credit
                             .AcType = GetAcType(.AcNo)
                             .TrnProcessType = TransProcessEnum.DayEndProcess
-                            If .InsertUpdateRecord(DataUpdateEnum.NewRecord) Then
+                            If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                 oNpaCal.UpdateStatusWhileProvVchGen(Autoinc, pWorkingDate, IsReversed, NpaNature)
                             End If
                         End If

@@ -1,6 +1,6 @@
 #Region "Imports"
 
-Imports Solroza.Banking.CBS.CBSEnums
+Imports Solroza.Banking.CBS.Enums
 
 
 Imports System.Data.SqlClient
@@ -1052,7 +1052,7 @@ SkipOverDueInterest:
                 If intNPARsnCode <> intNPACurrentCode Or Not blnNPA Then
                     If objAcNPA.GetCurrentNPAAcDetails(pAcno) Then
                         objAcNPA.IsReversed = 1
-                        objAcNPA.InsertUpdateRecord(Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.Modify)
+                        objAcNPA.InsertUpdateRecord(Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.Update)
                     End If
 
                     objAcNPA = New biNPAAcMaster
@@ -1092,7 +1092,7 @@ SkipOverDueInterest:
                             .NpaReasion10 = IIf(blnDueInterestChgRec = True, 1, 0)
                             .OperatorID = pOpr
                             .Status = 1
-                            .InsertUpdateRecord(Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.Modify)
+                            .InsertUpdateRecord(Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.Update)
                         End With
                     End If
                 End If
@@ -1225,7 +1225,7 @@ SkipOverDueInterest:
                     If .GetCurrentNPAAcDetails(pAcno) Then
                         .IsReversed = 1
                         .NormalDate = pWorkingDate
-                        .InsertUpdateRecord(Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.Modify)
+                        .InsertUpdateRecord(Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.Update)
                     End If
                 End With
 

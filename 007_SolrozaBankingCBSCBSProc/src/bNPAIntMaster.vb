@@ -270,7 +270,7 @@ Public Class bNPAIntMaster
         Dim l_sSql As String
         Try
             g_dbu = New dNPAIntMaster
-            If g_dbu.DBType = Enums.EnumClass.DataBaseTypeEnum.OracleDB Then
+            If g_dbu.DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
                 ' The ORDER BY sits in the inner query so rownum is applied after sorting. "rownum
                 ' < 2" keeps the first sorted row.
                 l_sSql = "select * from (select " & dbHelper.GetFieldNames("interestmaster") & " from interestmaster where acno =" & Acno & " and status < 5 and npastatus <=1 order by intapplydate) where rownum < 2 "
@@ -382,7 +382,7 @@ Public Class bNPAIntMaster
 		Try
 			g_dbu = New dNPAIntMaster
 			'if the recordset is nothing then get it
-			If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.duAddNew Then
+			If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
 				' The table loaded here supplies the columns for the new row. If a row is found,
 				' FillProperties also overwrites the properties before FillRs reads them.
 				GetRecord(Auto_Renamed)

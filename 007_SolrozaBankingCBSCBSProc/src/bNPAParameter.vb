@@ -342,7 +342,7 @@ Public Class bNPAParameter
             ' With no table loaded yet, or in add mode, the table is loaded for the current Code
             ' so the new row gets its columns from it. The new row is appended to that table
             ' before FillRs runs.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.AddMode Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 ' Only the columns are needed here; the row count of the returned table is not
                 ' checked.
                 GetRecord(Code)

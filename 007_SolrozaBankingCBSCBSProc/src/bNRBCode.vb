@@ -94,7 +94,7 @@ Public Class bNRBCode
             ci = Thread.CurrentThread.CurrentUICulture
             strLang = ci.TextInfo.CultureName
             Try
-                If UpdateMode = DataUpdateEnum.Add_dm Then
+                If UpdateMode = DataUpdateEnum.Insert Then
                     dr = rsMain.NewRow
                     dr("Code") = IIf(Code = "", DBNull.Value, Code)
                     dr("Descr") = IIf(Descr = "", DBNull.Value, Descr)
@@ -144,10 +144,10 @@ Public Class bNRBCode
         Dim vRs As New dNRBCode
         Try
             vRs = New dNRBCode
-            If UpdateMode = DataUpdateEnum.Add_dm AndAlso rsMain Is Nothing Then rsMain = New DataTable
+            If UpdateMode = DataUpdateEnum.Insert AndAlso rsMain Is Nothing Then rsMain = New DataTable
             ' GetRecord(0) replaces rsMain with the data layer's table, so the new row gets its
             ' columns. If a row for ID 0 exists, its values are loaded into the properties first.
-            If UpdateMode = DataUpdateEnum.Add_dm Then GetRecord(0)
+            If UpdateMode = DataUpdateEnum.Insert Then GetRecord(0)
             FillRs(UpdateMode)
             InsertUpdateRecord = vRs.InsertUpdateRecord(rsMain)
             ' Reloads the properties from row 0 after saving, so fields stored as DBNull read back

@@ -274,7 +274,7 @@ Partial Public Class bNewDate
                                 .RenewalPeriodMonth = 0
                             End If
                             .ExtConvRenInd = 10
-                            .InsertUpdateRecord(DataUpdateEnum.i_AddRecord)
+                            .InsertUpdateRecord(DataUpdateEnum.Insert)
                             DepositNumber = .DepositNumber
                             AcNo = .Acno
                             BranchCode = .BranchCode
@@ -319,11 +319,11 @@ Partial Public Class bNewDate
                             ' argument, are set to status 9 for the old deposit.
                             If oINT.GetRecord(.Acno, rsMain.Rows(intCount).Item("DepositNumber"), True, False) Then
                                 oINT.Status = 9
-                                oINT.InsertUpdateRecord(DataUpdateEnum.i_ModifyRecord)
+                                oINT.InsertUpdateRecord(DataUpdateEnum.Update)
                             End If
                             If oINT.GetRecord(.Acno, rsMain.Rows(intCount).Item("DepositNumber"), True, True) Then
                                 oINT.Status = 9
-                                oINT.InsertUpdateRecord(DataUpdateEnum.i_ModifyRecord)
+                                oINT.InsertUpdateRecord(DataUpdateEnum.Update)
                             End If
                             oINT = Nothing
 

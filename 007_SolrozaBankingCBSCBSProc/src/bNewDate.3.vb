@@ -222,7 +222,7 @@ Partial Public Class bNewDate
 
                                 End If
                                 'force lien authorization
-                                bLien.InsertUpdateRecord(DataUpdateEnum.UpdateRecord)
+                                bLien.InsertUpdateRecord(DataUpdateEnum.Update)
 
                             End If
                         End If
@@ -262,7 +262,7 @@ Partial Public Class bNewDate
 
             ' SQL databases do the whole update in one call and return here, so no progress events
             ' are raised on that path.
-            If objNewDate.DBType = DataBaseTypeEnum.SqlDB Then
+            If objNewDate.DBType = DataBaseTypeEnum.SQLSERVER Then
                 objNewDate.UpdateLoanInstallmenDueDate(WorkingDate, BJA)
                 Exit Sub
             End If
@@ -333,7 +333,7 @@ Partial Public Class bNewDate
                             ' The instalment row is saved before the loan record that carries the
                             ' new next instalment date.
                             objNewDate.UpdateRecord(AA, True)
-                            .InsertUpdateRecord(DataUpdateEnum.UpdateRecord)    'Updating Next Instalment Date
+                            .InsertUpdateRecord(DataUpdateEnum.Update)    'Updating Next Instalment Date
                         End If
                     End With
                 End If
@@ -540,7 +540,7 @@ Partial Public Class bNewDate
                                                 ' later runs check against the flexi minimum.
                                                 objDaily.Accounts.TDLink.FDOn = 1
                                                 objDaily.Accounts.TDLink.TdLinkDate = objDaily.Accounts.TDLink.TdLinkDate
-                                                objDaily.Accounts.TDLink.InsertUpdateRecord(DataUpdateEnum.UpdateRecord)
+                                                objDaily.Accounts.TDLink.InsertUpdateRecord(DataUpdateEnum.Update)
                                                 ' Charges are posted only after a deposit is made.
                                                 ' The credit to the sweep account follows only if
                                                 ' the source debit succeeds.

@@ -218,7 +218,7 @@ Partial Public Class bNewDate
 
                 ' InsertOnly writes a new record and does not update an existing one; on failure
                 ' DepositNumber is left unchanged.
-                If .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.InsertOnly) = False Then Exit Function
+                If .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert) = False Then Exit Function
 
             End With
             ' The deposit number is read back from the saved record rather than taken from DepNo.

@@ -101,7 +101,7 @@ Partial Public Class bNewDate
                 If CreditDebit < CreditDebitEnum.Transfer And pThroughSP = True Then
                     DailyTransaction = InsertThruSP(objDaily)
                 Else
-                    DailyTransaction = .InsertUpdateRecord(EnumClass.DataUpdateEnum.dAdd)
+                    DailyTransaction = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                 End If
 
                 'Only in Sub Trns
@@ -280,7 +280,7 @@ Partial Public Class bNewDate
                                     VoucherType = VoucherTypesEnum.Payment
                                     DailyTransaction()
                                 End If
-                                .InsertUpdateRecord(EnumClass.DataUpdateEnum.dUpdate)
+                                .InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                                 ' The row is marked in memory. All marks are saved together by
                                 ' UpdateRecord after the loop.
                                 rsMain.Rows(I).Item("paidstatus") = 1
@@ -325,7 +325,7 @@ Partial Public Class bNewDate
                     End Select
                     ' The next provision date never runs past maturity.
                     If (CDate(.ProvisionDueDate) > CDate(.MaturityDate)) Then .ProvisionDueDate = .MaturityDate
-                    .InsertUpdateRecord(EnumClass.DataUpdateEnum.dUpdate)
+                    .InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                 End If
             End With
         Catch ex As Exception
@@ -481,7 +481,7 @@ ErrLine:
                                     .PendingAmount = MinBalBR
                                     .PLAcNo = OdR.Item("chgplac")
                                     .Supervisor = UserId
-                                    .InsertUpdateRecord(EnumClass.DataUpdateEnum.dAdd)
+                                    .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                 End With
                             End If
                             If Amount <> 0 Then

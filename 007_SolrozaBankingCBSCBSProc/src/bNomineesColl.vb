@@ -227,7 +227,7 @@ Public Class bNomineesColl
                             oNominees.PhoneNo = .Item(lngCnt).PhoneNo
                             oNominees.AuthoPerson = .Item(lngCnt).AuthoPerson
                             oNominees.AuthoPersonRelation = .Item(lngCnt).AuthoPersonRelation
-                            oNominees.InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateRecord)
+                            oNominees.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                             If RecordChanges Then
                                 If .Item(lngCnt).Name.ToString <> oNomineesColl.Item(lngCnt).Name Then
                                     oChngHst.AddChanges(.Item(lngCnt).BranchCode, lngChangeNo, "Nominees", "Name", oNomineesColl.Item(lngCnt).Name, "Old Name : " & oNomineesColl.Item(lngCnt).Name, .Item(lngCnt).Name.ToString, "New Name : " & .Item(lngCnt).Name.ToString, .Item(lngCnt).Acno, .Item(lngCnt).DepositNumber, lngWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, oNominees.Auto_Renamed, 0, EnumClass.AccountOpeningProcessEnum.AcMembers, Nothing)
@@ -283,7 +283,7 @@ Public Class bNomineesColl
                         oNominees.PhoneNo = .Item(lngCnt).PhoneNo
                         oNominees.AuthoPerson = .Item(lngCnt).AuthoPerson
                         oNominees.AuthoPersonRelation = .Item(lngCnt).AuthoPersonRelation
-                        oNominees.InsertUpdateRecord(EnumClass.DataUpdateEnum.NewRecord)
+                        oNominees.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                         If RecordChanges Then
                             ' For a new row, Name, Relation and BirthDate joined by ";" serve as
                             ' both the value and the description.

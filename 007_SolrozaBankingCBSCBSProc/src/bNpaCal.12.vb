@@ -1650,7 +1650,7 @@ Partial Public Class bNpaCal
                     ' status 1 record is inserted, so only one record is current.
                     If objNPAAcMaster.GetCurrentNPAAcDetails(pAcno) = True Then
                         objNPAAcMaster.Status = 9
-                        objNPAAcMaster.InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                        objNPAAcMaster.InsertUpdateRecord(DataUpdateEnum.Update)
                     End If
                     objNPAAcMaster = New biNPAAcMaster
                     With objNPAAcMaster
@@ -1675,7 +1675,7 @@ Partial Public Class bNpaCal
                         .OperatorID = pOpr
                         .Status = 1
                         .IsReversed = 0
-                        .InsertUpdateRecord(DataUpdateEnum.InsertData)
+                        .InsertUpdateRecord(DataUpdateEnum.Insert)
                     End With
 
                     ' For the SSBL configuration, an account moving from code 2 or below to
@@ -1860,7 +1860,7 @@ Partial Public Class bNpaCal
                             .IsReversed = 0
                             .ToGenerateVoucher = 1
                             dblProvisionForNatureOne = .Provision
-                            .InsertUpdateRecord(DataUpdateEnum.InsertData)
+                            .InsertUpdateRecord(DataUpdateEnum.Insert)
                         End With
                     End If
 
@@ -1902,7 +1902,7 @@ Partial Public Class bNpaCal
                                 .IsReversed = 0
                                 .ToGenerateVoucher = 1
                                 dblProvision = .Provision
-                                .InsertUpdateRecord(DataUpdateEnum.InsertData)
+                                .InsertUpdateRecord(DataUpdateEnum.Insert)
                             End With
                         End If
                         ' When a parameter record exists for the adopted code, its unsecured
@@ -1927,7 +1927,7 @@ Partial Public Class bNpaCal
                                 .IsReversed = 0
                                 .ToGenerateVoucher = 1
                                 dblProvision = dblProvision + .Provision
-                                .InsertUpdateRecord(DataUpdateEnum.InsertData)
+                                .InsertUpdateRecord(DataUpdateEnum.Insert)
                             End With
                         End If
                     Else
@@ -1956,7 +1956,7 @@ Partial Public Class bNpaCal
                                 .IsReversed = 0
                                 .ToGenerateVoucher = 1
                                 dblProvision = .Provision
-                                .InsertUpdateRecord(DataUpdateEnum.InsertData)
+                                .InsertUpdateRecord(DataUpdateEnum.Insert)
                             End With
                         End If
                     End If

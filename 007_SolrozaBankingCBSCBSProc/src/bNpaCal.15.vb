@@ -366,7 +366,7 @@ Partial Public Class bNpaCal
                                     ' ClaimAmount instead of replacing it.
                                     clsLoanGuarantee.ClaimAmount = clsLoanGuarantee.ClaimAmount + .Amount
                                     clsLoanGuarantee.ClaimDate = pWorkingDate
-                                    clsLoanGuarantee.InsertUpdateRecord(DataUpdateEnum.UpdateRecord)
+                                    clsLoanGuarantee.InsertUpdateRecord(DataUpdateEnum.Update)
                                 End If
                             End If
                         End If

@@ -58,7 +58,7 @@ Partial Public Class bNpaCal
                 .OperatorID = pOpr
                 .Status = 1
                 .IsReversed = 0
-                .InsertUpdateRecord(EnumClass.DataUpdateEnum.NewRec)
+                .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
             End With
             ' Uses the same date as EffDate, so the account master and the new record agree.
             If blnUpdateActualNPADate = True Then

@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 
 Imports System.Data.SqlClient
-Imports Solroza.Banking.CBS.CBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports WCurrency = System.Decimal
 Imports WDouble = System.Double
 

@@ -97,7 +97,7 @@ Partial Public Class bNpaCal
                 ' AutoNo 0 means no NPA record exists for this working date and account, so a new
                 ' one is inserted. Otherwise that day's record is overwritten, so a rerun on the
                 ' same date does not add a second row.
-                If objNAc.InsertUpdateRecord(IIf(AutoNo = 0, DataUpdateEnum.enuInsert, DataUpdateEnum.enuUpdate)) = False Then Exit Function
+                If objNAc.InsertUpdateRecord(IIf(AutoNo = 0, DataUpdateEnum.Insert, DataUpdateEnum.Update)) = False Then Exit Function
                 'Mark Ip Outstanding
                 PendingAmt = objAcInt.getIntPending(rsMain.Rows(0)("Acno"), dInterestMaster.IntPendingType.Principal)
                 If PendingAmt > 0 Then
@@ -110,7 +110,7 @@ Partial Public Class bNpaCal
                         If objNpaPC.GetRecord(AutoNo) = True Then
                             ProvRev = objNpaPC.NetAmount
                             objNpaPC.Status = 2
-                            If objNpaPC.InsertUpdateRecord(DataUpdateEnum.enuUpdate) = False Then Exit Function
+                            If objNpaPC.InsertUpdateRecord(DataUpdateEnum.Update) = False Then Exit Function
                         End If
                     End If
                     If PendingAmt > 0 Then
@@ -133,7 +133,7 @@ Partial Public Class bNpaCal
                         objNpaPC.Status = 1
                         objNpaPC.GlPlAcRef = 0
 
-                        If objNpaPC.InsertUpdateRecord(IIf(AutoNo = 0, DataUpdateEnum.enuInsert, DataUpdateEnum.enuUpdate)) = False Then Exit Function
+                        If objNpaPC.InsertUpdateRecord(IIf(AutoNo = 0, DataUpdateEnum.Insert, DataUpdateEnum.Update)) = False Then Exit Function
                     End If
                     ' Runs only when pending principal is positive. If it fails, the method stops
                     ' before the principal provision is recalculated.
@@ -147,7 +147,7 @@ Partial Public Class bNpaCal
                     If objNpaPC.GetRecord(AutoNo) = True Then
                         ProvRev = objNpaPC.NetAmount
                         objNpaPC.Status = 2
-                        If objNpaPC.InsertUpdateRecord(DataUpdateEnum.enuUpdate) = False Then Exit Function
+                        If objNpaPC.InsertUpdateRecord(DataUpdateEnum.Update) = False Then Exit Function
                     End If
                 End If
 
@@ -169,7 +169,7 @@ Partial Public Class bNpaCal
                 objNpaPC.NetAmount = objNpaPC.Provision
                 objNpaPC.Operator_Renamed = UserId
                 objNpaPC.Status = 1
-                If objNpaPC.InsertUpdateRecord(IIf(AutoNo = 0, DataUpdateEnum.enuInsert, DataUpdateEnum.enuUpdate)) = False Then Exit Function
+                If objNpaPC.InsertUpdateRecord(IIf(AutoNo = 0, DataUpdateEnum.Insert, DataUpdateEnum.Update)) = False Then Exit Function
                 'Mark Ip Outstanding
                 PendingAmt = objAcInt.getIntPending(drMain("Acno"), dInterestMaster.IntPendingType.Interest)
                 If PendingAmt > 0 Then
@@ -179,7 +179,7 @@ Partial Public Class bNpaCal
                         If objNpaPC.GetRecord(AutoNo) = True Then
                             ProvRev = objNpaPC.NetAmount
                             objNpaPC.Status = 2
-                            If objNpaPC.InsertUpdateRecord(DataUpdateEnum.enuUpdate) = False Then Exit Function
+                            If objNpaPC.InsertUpdateRecord(DataUpdateEnum.Update) = False Then Exit Function
                         End If
                     End If
                     AutoNo = objNpaPC.GetAutoNo(WorkingDate, drMain("Acno"), 3)
@@ -199,14 +199,14 @@ Partial Public Class bNpaCal
                     objNpaPC.Status = 1
                     objNpaPC.GlPlAcRef = 0
 
-                    If objNpaPC.InsertUpdateRecord(IIf(AutoNo = 0, DataUpdateEnum.enuInsert, DataUpdateEnum.enuUpdate)) = False Then Exit Function
+                    If objNpaPC.InsertUpdateRecord(IIf(AutoNo = 0, DataUpdateEnum.Insert, DataUpdateEnum.Update)) = False Then Exit Function
                 End If
                 'Update Customer
                 objCust = New bCustomer
                 If objCust.GetRecord(drMain("CustomerNumber")) Then
                     objCust.NpaDate = NpaDate
                     objCust.IsNPA = 1
-                    objCust.InsertUpdateRecord(DataUpdateEnum.enuUpdate)
+                    objCust.InsertUpdateRecord(DataUpdateEnum.Update)
                 End If
                 objCust = Nothing
 
@@ -232,7 +232,7 @@ Partial Public Class bNpaCal
                         objNAc.Status = 9
                         objNAc.NormalDate = WorkingDate
                         objNAc.Operator_Renamed = UserId
-                        If objNAc.InsertUpdateRecord(DataUpdateEnum.enuUpdate) = False Then Exit Function
+                        If objNAc.InsertUpdateRecord(DataUpdateEnum.Update) = False Then Exit Function
                     End If
                 End If
 
@@ -242,7 +242,7 @@ Partial Public Class bNpaCal
                     If objNpaPC.GetRecord(AutoNo) = True Then
                         ProvRev = objNpaPC.NetAmount
                         objNpaPC.Status = 2
-                        If objNpaPC.InsertUpdateRecord(DataUpdateEnum.enuUpdate) = False Then Exit Function
+                        If objNpaPC.InsertUpdateRecord(DataUpdateEnum.Update) = False Then Exit Function
                     End If
                 End If
 
@@ -265,7 +265,7 @@ Partial Public Class bNpaCal
                     objNpaPC.NetAmount = objNpaPC.Provision
                     objNpaPC.Operator_Renamed = UserId
                     objNpaPC.Status = 1
-                    If objNpaPC.InsertUpdateRecord(IIf(AutoNo = 0, DataUpdateEnum.enuInsert, DataUpdateEnum.enuUpdate)) = False Then Exit Function
+                    If objNpaPC.InsertUpdateRecord(IIf(AutoNo = 0, DataUpdateEnum.Insert, DataUpdateEnum.Update)) = False Then Exit Function
                 Else
                     NpaPrincipalProvisionCr = NpaPrincipalProvisionCr - ProvRev
                 End If
@@ -278,14 +278,14 @@ Partial Public Class bNpaCal
                 If (objN.GetCustomerOtherNpaAcCount(drMain("Acno")) = (0)) AndAlso (objCust.GetRecord(drMain("CustomerNumber"))) AndAlso (objCust.IsNPA = 1) Then
                     objCust.NPARevDate = WorkingDate
                     objCust.IsNPA = 0
-                    objCust.InsertUpdateRecord(DataUpdateEnum.enuUpdate)
+                    objCust.InsertUpdateRecord(DataUpdateEnum.Update)
                 End If
                 objCust = Nothing
                 objN = Nothing
             End If
             ' The account's NPACode and NpaDate changes are saved only here, after the provision
             ' records. Any earlier Exit Function leaves the account row unchanged.
-            objAc.InsertUpdateRecord(DataUpdateEnum.enuUpdate)
+            objAc.InsertUpdateRecord(DataUpdateEnum.Update)
             MarkNPA = True
         Catch ex As Exception
             Throw VSTLError(ex, "MarkNPA", g_modName)
@@ -335,7 +335,7 @@ Partial Public Class bNpaCal
                     ' voucher is saved as an NPA calculation entry.
                     .TrnProcessType = TransProcessEnum.enuNpaCalculation
                     If .IsValid Then
-                        .InsertUpdateRecord(DataUpdateEnum.enuInsert)
+                        .InsertUpdateRecord(DataUpdateEnum.Insert)
                     Else
                         ErrStr = .ErrorStr
                     End If

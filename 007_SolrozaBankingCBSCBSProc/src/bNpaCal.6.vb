@@ -57,7 +57,7 @@ Partial Public Class bNpaCal
                 bNpaProv.Operator_Renamed = CInt(UserId)
                 ' Returns False at the first failed update. Reversals already written for this
                 ' account stay written.
-                If Not bNpaProv.InsertUpdateRecord(DataUpdateEnum.UpdateData) Then
+                If Not bNpaProv.InsertUpdateRecord(DataUpdateEnum.Update) Then
                     Exit Function
                 End If
             End If
@@ -76,7 +76,7 @@ Partial Public Class bNpaCal
                     bNpaProv.LastDateofRevers = WDate
                     bNpaProv.ReversAmount = bNpaProv.Provision
                     bNpaProv.Operator_Renamed = CInt(UserId)
-                    If Not bNpaProv.InsertUpdateRecord(DataUpdateEnum.UpdateData) Then
+                    If Not bNpaProv.InsertUpdateRecord(DataUpdateEnum.Update) Then
                         Exit Function
                     End If
                 End If
@@ -98,7 +98,7 @@ Partial Public Class bNpaCal
                     bNpaProv.Operator_Renamed = CInt(UserId)
                     bNpaProv.LastDateofRevers = WDate
                     bNpaProv.ReversAmount = bNpaProv.Provision
-                    If Not bNpaProv.InsertUpdateRecord(DataUpdateEnum.UpdateData) Then
+                    If Not bNpaProv.InsertUpdateRecord(DataUpdateEnum.Update) Then
                         Exit Function
                     End If
                 End If
@@ -167,7 +167,7 @@ Partial Public Class bNpaCal
                 ' Uses the class field NpaDate, which must be set before this runs.
                 dpc.NpaDate = NpaDate
                 dpc.Npastatus = 2
-                If Not dpc.InsertUpdateRecord(DataUpdateEnum.UpdateData) Then Exit Function
+                If Not dpc.InsertUpdateRecord(DataUpdateEnum.Update) Then Exit Function
             Loop
             InterestToNpaInt = True
         Catch ex As Exception
@@ -309,7 +309,7 @@ Partial Public Class bNpaCal
                         ' abbreviation follows the current culture.
                         dp.LastDtRec = Format(WorkingDate, "dd-MMM-yyyy")
                         dp.NetAmount = dp.NetAmount - Amount
-                        If Not dp.InsertUpdateRecord(DataUpdateEnum.UpdateData) Then Exit Function
+                        If Not dp.InsertUpdateRecord(DataUpdateEnum.Update) Then Exit Function
                         Exit For
                     Else
                         dp.AmountRec = dp.AmountRec + dp.NetAmount
@@ -319,7 +319,7 @@ Partial Public Class bNpaCal
                         ' recorded on any row.
                         Amount = Amount - dp.NetAmount
                         dp.NetAmount = 0
-                        If Not dp.InsertUpdateRecord(DataUpdateEnum.UpdateData) Then Exit Function
+                        If Not dp.InsertUpdateRecord(DataUpdateEnum.Update) Then Exit Function
                     End If
                 End If
             Next
@@ -355,14 +355,14 @@ Partial Public Class bNpaCal
                         dp.AmountRec = dp.AmountRec + Amount
                         dp.LastDtRec = Format(WorkingDate, "dd-MMM-yyyy")
                         dp.NetAmount = dp.NetAmount - Amount
-                        If Not dp.InsertUpdateRecord(DataUpdateEnum.UpdateData) Then Exit Function
+                        If Not dp.InsertUpdateRecord(DataUpdateEnum.Update) Then Exit Function
                         Exit For
                     Else
                         dp.AmountRec = dp.AmountRec + dp.NetAmount
                         dp.LastDtRec = Format(WorkingDate, "dd-MMM-yyyy")
                         Amount = Amount - dp.NetAmount
                         dp.NetAmount = 0
-                        If Not dp.InsertUpdateRecord(DataUpdateEnum.UpdateData) Then Exit Function
+                        If Not dp.InsertUpdateRecord(DataUpdateEnum.Update) Then Exit Function
                     End If
                 End If
             Next

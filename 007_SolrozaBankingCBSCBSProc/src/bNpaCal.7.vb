@@ -24,7 +24,7 @@ Partial Public Class bNpaCal
                         Interest.ReverseAmount += Amount
                         Interest.ReverseDate = Format(WorkingDate, "dd-MM-yyyy")
                         Interest.NetAmount -= Amount
-                        If Not Interest.InsertUpdateRecord(DataUpdateEnum.FlagMod) Then GoTo Err
+                        If Not Interest.InsertUpdateRecord(DataUpdateEnum.Update) Then GoTo Err
                         Exit For
                     Else
                         Interest.ReverseAmount += Interest.NetAmount
@@ -33,7 +33,7 @@ Partial Public Class bNpaCal
                         ' ByRef, so the caller also sees the remainder.
                         Amount -= Interest.NetAmount
                         Interest.NetAmount = 0
-                        If Not Interest.InsertUpdateRecord(DataUpdateEnum.FlagMod) Then GoTo Err
+                        If Not Interest.InsertUpdateRecord(DataUpdateEnum.Update) Then GoTo Err
                     End If
                 End If
             Next

@@ -112,7 +112,7 @@ Public Class bNpaReasion
             ' Or evaluates both sides. The table is refetched by Code so the new row gets the data
             ' layer's columns. If a row for Code exists, its stored values are reloaded into the
             ' properties before FillRs runs.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Add_dm Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 GetRecord(Code)
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)

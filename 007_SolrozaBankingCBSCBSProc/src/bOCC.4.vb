@@ -314,13 +314,13 @@ Partial Public Class bocc
             docc = New CBSData.docc
             ' Add mode, or a save with nothing loaded, starts a new row in a table fetched with
             ' zero keys.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.AddFlag Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = docc.GetRecord(0, 0, 0, 0, Nothing)
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)
             End If
 
-            If UpdateMode = DataUpdateEnum.AddFlag Then
+            If UpdateMode = DataUpdateEnum.Insert Then
 
                 If mBillsControlBranch.GetRecForBasenCallCode(BaseType, mBillsControl.callingCode, BranchCode) Then
 
@@ -364,7 +364,7 @@ Partial Public Class bocc
                 If updated Then
                     ' The branch running number is written back only after the bill row is saved,
                     ' so a failed insert leaves the stored last running number unchanged.
-                    mBillsControlBranch.InsertUpdateRecord(DataUpdateEnum.UpdateFlag)
+                    mBillsControlBranch.InsertUpdateRecord(DataUpdateEnum.Update)
                 End If
 
 
@@ -408,7 +408,7 @@ Partial Public Class bocc
 
             docc = Nothing
 
-            If UpdateMode = DataUpdateEnum.AddFlag Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' In add mode Number is refreshed from the saved row's OccNo.
                 If updated Then Number = rsMain.Rows(0)("OccNo")
             End If

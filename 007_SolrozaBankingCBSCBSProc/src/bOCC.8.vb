@@ -27,7 +27,7 @@ Partial Public Class bocc
                 ' The day count is the difference between the two dates. For example, the 1st to
                 ' the 31st of a month gives 30.
                 .Particulars = "Amortisation of Int. on OCC " & BillCtrlType & "/" & Number & "/" & OCCYear & " Period : " & pFromDt & " - " & pToDt & " Days : " & DateDiff(DateInterval.Day, CDate(pFromDt), CDate(pToDt))
-                .InsertUpdateRecord(DataUpdateEnum.NewRecord)
+                .InsertUpdateRecord(DataUpdateEnum.Insert)
             End With
 
             ' Always returns Nothing.
@@ -70,7 +70,7 @@ Partial Public Class bocc
                 'Get usedlimit of Ac No and Limit Type from or_limt table.
                 If .GetRecord(Acno, liPartyLimittype, BranchCode) Then
                     .usedlimit = CDec(.usedlimit + pPurchaseAmt)
-                    fUpdateCPLimit = .InsertUpdateRecord(DataUpdateEnum.ModifyCustLimitType)
+                    fUpdateCPLimit = .InsertUpdateRecord(DataUpdateEnum.Update)
                 Else
                     ' An account with no limit record of this type counts as success.
                     fUpdateCPLimit = True
@@ -357,8 +357,8 @@ Partial Public Class bocc
                 End If
                 ' Customer leg first. The opposite leg below goes to the control type's
                 ' interest-receivable P&L account with the same amount and narration.
-                fPostDiffVoucher = bOCC.PostDailyTrans(DueDtAuthoNode, lDiffAmount, lDrCr, lNarration, Acno, Number, FetchWorkingDate(BranchCode), TrnTypeGroup.BillsType, TrnTypes.OCCDiffInterest, 1, PostingModule.OCC, 0, BranchCode, DueDtSupervisor, DueDtOperator, DataUpdateEnum.NewRecord, "", 0, FetchWorkingDate(BranchCode), True, False, False, True, True, "", 0, Nothing, 0, False)
-                fPostDiffVoucher = bOCC.PostDailyTrans(DueDtAuthoNode, lDiffAmount, lCrDr, lNarration, lToGlPlAc, Number, FetchWorkingDate(BranchCode), TrnTypeGroup.BillsType, TrnTypes.OCCDiffInterest, 1, PostingModule.OCC, 0, BranchCode, DueDtSupervisor, DueDtOperator, DataUpdateEnum.NewRecord, "", 0, FetchWorkingDate(BranchCode), True, False, False, True, True, "", 0, Nothing, 0, False)
+                fPostDiffVoucher = bOCC.PostDailyTrans(DueDtAuthoNode, lDiffAmount, lDrCr, lNarration, Acno, Number, FetchWorkingDate(BranchCode), TrnTypeGroup.BillsType, TrnTypes.OCCDiffInterest, 1, PostingModule.OCC, 0, BranchCode, DueDtSupervisor, DueDtOperator, DataUpdateEnum.Insert, "", 0, FetchWorkingDate(BranchCode), True, False, False, True, True, "", 0, Nothing, 0, False)
+                fPostDiffVoucher = bOCC.PostDailyTrans(DueDtAuthoNode, lDiffAmount, lCrDr, lNarration, lToGlPlAc, Number, FetchWorkingDate(BranchCode), TrnTypeGroup.BillsType, TrnTypes.OCCDiffInterest, 1, PostingModule.OCC, 0, BranchCode, DueDtSupervisor, DueDtOperator, DataUpdateEnum.Insert, "", 0, FetchWorkingDate(BranchCode), True, False, False, True, True, "", 0, Nothing, 0, False)
             End If
         Catch ex As Exception
             Throw LANVOVEXError(ex, "fPostDiffVoucher", g_modName)

@@ -108,7 +108,7 @@ Inherits BusinessCommon
             End If
             DOCCBankMaster = New dOCCBankMaster
             If (rsMain Is Nothing) Then rsMain = New DataTable
-            If (UpdateMode = Enums.EnumClass.DataUpdateEnum.enmAdd) Then 'Add new record
+            If (UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert) Then 'Add new record
                 BSTNew = New bOCCBankMaster
                 ' The duplicate check uses a separate instance so this object's rsMain and
                 ' properties are not overwritten.

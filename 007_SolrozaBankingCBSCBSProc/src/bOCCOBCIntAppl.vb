@@ -1091,7 +1091,7 @@ ExitSub:
                 .TrnDate = CStr(Format(FetchWorkingDate(pBrCode), "DD/MMM/YYYY"))
                 .Authorised = 1
                 .Particulars = "Reservers bought back to PL Int.Rec Ac"
-                .InsertUpdateRecord(EnumClass.DataUpdateEnum.enInsert)
+                .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
 
                 .Auto_Renamed = 0
                 .CrDr = 3 'enAssetDebit
@@ -1105,7 +1105,7 @@ ExitSub:
                 .DenominationFlag = 1
                 .Authorised = 1
                 .Particulars = "Reservers bought back from GL  Rec'ble Ac"
-                .InsertUpdateRecord(EnumClass.DataUpdateEnum.enInsert)
+                .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
             End With
 
 

@@ -303,7 +303,7 @@ Public Class bOCCOBCIntRate
         Dim DAL As dOCCOBCIntRate = Nothing
         Try
             DAL = New dOCCOBCIntRate
-            If (UpdateMode = EnumClass.DataUpdateEnum.Add) Then
+            If (UpdateMode = EnumClass.DataUpdateEnum.Insert) Then
                 ' The "1 = 2" filter returns the table schema with no rows. The new row is then
                 ' row 0, which is the row FillRs fills.
                 rsMain = DAL.GetRecord(EnumClass.EnOCCOBCBaseType.None, , String.Concat(dbHelper.GetSelectQuery("occobcintrate"), " where 1 = 2"))

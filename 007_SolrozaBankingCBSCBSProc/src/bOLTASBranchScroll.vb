@@ -111,7 +111,7 @@ Public Class bOLTASBranchScroll
             ' lookup with sub-head 0 gives the table its columns. If a row exists for sub-head 0,
             ' FillProperties replaces the values the caller set before FillRs writes them, and the
             ' new row is not Rows(0).
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Add Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 GetRecord(mvarBranchCode, 0)
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)

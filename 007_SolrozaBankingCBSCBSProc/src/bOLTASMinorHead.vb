@@ -144,7 +144,7 @@ Public Class bOLTASMinorHead
 
         Try
             dOLTASMinorHead = New dOLTASMinorHead
-            If (rsMain Is Nothing) Or UpdateMode = DataUpdateEnum.FreshInsert Then
+            If (rsMain Is Nothing) Or UpdateMode = DataUpdateEnum.Insert Then
                 ' Loads the table for code 0 to get its columns, then appends the new row.
                 GetRecord(0)
 

@@ -130,7 +130,7 @@ Public Class bOLTASPayNature
 
         Try
             dOLTASPayNature = New dOLTASPayNature
-            If (rsMain Is Nothing) Or UpdateMode = DataUpdateEnum.FreshInsert Then
+            If (rsMain Is Nothing) Or UpdateMode = DataUpdateEnum.Insert Then
                 GetRecord("")
 
                 dr = rsMain.NewRow

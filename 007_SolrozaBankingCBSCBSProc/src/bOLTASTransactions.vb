@@ -433,7 +433,7 @@ Public Class bOLTASTransactions
             db = New dOLTASTransactions
             ' Or evaluates both sides. With rsMain Nothing, the test still holds for any
             ' UpdateMode, so a first save is always an insert.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.NewDataMode Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 ' GetRecord(0) is used to give rsMain the table structure before a row is added.
                 ' If a row with key 0 exists, it also overwrites every property from that row
                 ' before FillRs reads them.

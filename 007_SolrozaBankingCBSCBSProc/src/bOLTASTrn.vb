@@ -535,7 +535,7 @@ Public Class bOLTASTrn
                 GetRecord(0)
             End If
 
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Add Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 'add a new row
                 rsRow = rsMain.NewRow
                 rsMain.Rows.Add(rsRow)
@@ -572,7 +572,7 @@ Public Class bOLTASTrn
                 ' formatted, so each successful call uses up one number. If the sub-head is
                 ' not found or its save reports failure, the function returns an empty string.
                 balgovsubHead.RunningScrollNo = balgovsubHead.RunningScrollNo + 1
-                If balgovsubHead.InsertUpdateRecord(ENUMS.EnumClass.DataUpdateEnum.UpdateRecord) Then
+                If balgovsubHead.InsertUpdateRecord(ENUMS.EnumClass.DataUpdateEnum.Update) Then
                     ' The running number is zero padded and then cut to its last four digits.
                     ' Prefix "AB" with 7 gives "AB0007", and with 12345 gives "AB2345". The
                     ' prefix is trimmed, so its trailing spaces never reach the scroll number.

@@ -155,7 +155,7 @@ Public Class bOfflineLimits
             ' A new record loads the table for account 0 and appends a blank row. FillRs writes to
             ' row 0, so that row is the new one only when account 0 has no stored row. An update
             ' runs RecordChanges first, while the row still holds the old values.
-            If Me.rsMain Is Nothing OrElse UpdateMode = EnumClass.DataUpdateEnum.InsertNewRec Then
+            If Me.rsMain Is Nothing OrElse UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 GetRecord(0)
                 Me.rsMain.Rows.Add(Me.rsMain.NewRow())
             Else : RecordChanges()

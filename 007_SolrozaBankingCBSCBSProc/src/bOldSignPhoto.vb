@@ -270,7 +270,7 @@ Public Class bOldSignPhoto
     Public Function InsertUpdateRecord(ByVal UpdateMode As EnumClass.DataUpdateEnum) As Boolean
         Try
             If IsNothing(rsMain) Then rsMain = New DataTable
-            If UpdateMode = EnumClass.DataUpdateEnum.Add Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' The lookup with 0 gives rsMain its columns for the new row. FillRs fills
                 ' Rows(0), so the new row must be the only row, and the lookup must come back
                 ' empty. That empty lookup also leaves the not-found message in ErrorStr, even

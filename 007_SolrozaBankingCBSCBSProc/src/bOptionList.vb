@@ -258,7 +258,7 @@ Public Class bOptionList
             ' For an add, or when nothing is loaded, GetRecord(0) reloads rsMain and a new row is
             ' appended. FillRs still writes row 0, so the appended row is row 0 only if
             ' GetRecord(0) found nothing.
-            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.RecordAdd Then
+            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 GetRecord(0)
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)

@@ -106,7 +106,7 @@ Public Class bOrganizationMaster
             End If
             ' FillRs writes only to row 0, so add mode expects an empty rsMain. If a row was
             ' already loaded, row 0 is overwritten and the new row stays blank at index 1.
-            If UpdateMode = DataUpdateEnum.csAdd Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 Dim objRow As DataRow
                 objRow = rsMain.NewRow
                 rsMain.Rows.Add(objRow)

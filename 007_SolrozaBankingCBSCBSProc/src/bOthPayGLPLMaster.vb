@@ -327,7 +327,7 @@ Public Class bOthPayGLPLMaster
             cDataAccess = New Solroza.Banking.CBS.CBSData.dOthPayGLPLMaster
             ErrorStr = ""
             dt = rsMain
-            If (UpdateMode = EnumClass.DataUpdateEnum.UPD_Add) Then
+            If (UpdateMode = EnumClass.DataUpdateEnum.Insert) Then
                 'Check the validity of GlPlAcNo primary key
                 dt = cDataAccess.GetRecord(GlPlAcNo, Nothing)
                 If dt Is Nothing Then
@@ -358,7 +358,7 @@ Public Class bOthPayGLPLMaster
                 Status = 0
             End If
 
-            If UpdateMode = EnumClass.DataUpdateEnum.UPD_Ed Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Update Then
                 RecordChanges()
             End If
             ' FillRs must run after RecordChanges. Until then rsMain still holds the stored
@@ -371,7 +371,7 @@ Public Class bOthPayGLPLMaster
             FillProperties()
             'Insert Ends
             'Make Entry in the ChangeHistory Table
-            If UpdateMode = EnumClass.DataUpdateEnum.UPD_Add Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' The change history is written under branch 9999 when no branch was supplied.
                 ' RecordChanges uses the same default.
                 If CorrectedBranchCode = 0 Then
@@ -408,15 +408,15 @@ Public Class bOthPayGLPLMaster
                 ' Pass and reject both mark the record authorised and store the supervisor and
                 ' node. Only Status tells them apart: 1 for pass, 9 for reject. Any other value
                 ' saves nothing and returns False.
-                If pntPassReject = EnumClass.TransactionPassRejectEnum.pntPass Then
+                If pntPassReject = EnumClass.TransactionPassRejectEnum.Pass Then
                     Status = 1
                     ' Saving in edit mode makes RecordChanges log the authorisation fields against
                     ' the stored row.
-                    If InsertUpdateRecord(EnumClass.DataUpdateEnum.UPD_Ed) Then bSucceed = True
+                    If InsertUpdateRecord(EnumClass.DataUpdateEnum.Update) Then bSucceed = True
 
-                ElseIf pntPassReject = EnumClass.TransactionPassRejectEnum.pntReject Then
+                ElseIf pntPassReject = EnumClass.TransactionPassRejectEnum.Reject Then
                     Status = 9
-                    If InsertUpdateRecord(EnumClass.DataUpdateEnum.UPD_Ed) Then bSucceed = True
+                    If InsertUpdateRecord(EnumClass.DataUpdateEnum.Update) Then bSucceed = True
 
                 End If
             End If

@@ -258,7 +258,7 @@ Public Class bOthPayTaxPattern
         Dim dataOthPayTaxPattern As CBSData.dOthPayTaxPattern
         Try
             dataOthPayTaxPattern = New CBSData.dOthPayTaxPattern
-            If UpdateMode = DataUpdateEnum.enmAdd Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' Loads rsMain so it has the table's columns before a new row is appended. If a
                 ' row with Auto 0 came back, FillProperties would overwrite the caller's values
                 ' before FillRs copies them.
@@ -277,7 +277,7 @@ Public Class bOthPayTaxPattern
             ' Re-reads the saved row, so Auto_Renamed and the other properties reflect what the
             ' data layer left in rsMain. The history entry below uses that value.
             FillProperties()
-            If UpdateMode = DataUpdateEnum.enmAdd Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' A branch code of 0 is replaced by 9999 before it reaches the history.
                 ' RecordChanges does the same.
                 If CorrectedBranchCode = 0 Then
@@ -339,7 +339,7 @@ Public Class bOthPayTaxPattern
 
                     ' This replaces rsMain with a fresh table from GetRecord(0). The closed old
                     ' row is no longer held in rsMain after this call.
-                    UpdateDateAndRateChange = InsertUpdateRecord(DataUpdateEnum.enmAdd)
+                    UpdateDateAndRateChange = InsertUpdateRecord(DataUpdateEnum.Insert)
                 End If
             End If
             UpdateDateAndRateChange = True

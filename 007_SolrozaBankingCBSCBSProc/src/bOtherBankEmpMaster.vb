@@ -215,21 +215,21 @@ Public Class bOtherBankEmpMaster
             ' GetRecord(0, "") is called only to obtain the column layout. The values the caller
             ' set survive only if no row matches, since FillProperties would otherwise overwrite
             ' them. AddEdit is forced to csAdd here.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.csAdd Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 Me.GetRecord(0, "")
                 Dim objRow As DataRow
                 objRow = rsMain.NewRow
                 rsMain.Rows.Add(objRow)
-                Me.AddEdit = AcAddEditEnum.csAdd
+                Me.AddEdit = AcAddEditEnum.Add
             End If
 
             ' RecordChanges runs before FillRS, so the history keeps the values as last loaded,
             ' that is, before this edit. Any other AddEdit value leaves Authorised unchanged.
-            If Me.AddEdit = AcAddEditEnum.csEdit Then
+            If Me.AddEdit = AcAddEditEnum.Modify Then
                 RecordChanges()
                 Me.Authorised = 2
-            ElseIf Me.AddEdit = AcAddEditEnum.csAdd Then
+            ElseIf Me.AddEdit = AcAddEditEnum.Add Then
                 Me.Authorised = 0
             End If
 

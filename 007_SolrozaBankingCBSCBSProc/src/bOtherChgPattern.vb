@@ -144,7 +144,7 @@ Public Class bOtherChgPattern
             If Me.rsMain Is Nothing Then
                 Me.rsMain = New DataTable
             End If
-            If UpdateMode = DataUpdateEnum.UpdateRecord Then
+            If UpdateMode = DataUpdateEnum.Update Then
                 ' The lookup only supplies the table's columns, and it sets ErrorStr to "Record
                 ' not Found" as a side effect. It assumes no row is stored for type 0 and charge
                 ' 0: FillRs writes only Rows(0), so the new row added below gets the values only
@@ -161,7 +161,7 @@ Public Class bOtherChgPattern
             blnRetVal = objOtherChgPattern.InsertUpdateRecord(Me.rsMain)
             ' Copies the saved row back into the properties so that they match what was written.
             FillProperties()
-            If UpdateMode = DataUpdateEnum.UpdateRecord Then
+            If UpdateMode = DataUpdateEnum.Update Then
                 ' Add New Record to Change History Table
                 If Me.CorrectedBranchCode = 0 Then Me.CorrectedBranchCode = 9999
                 ' For a new record, one history entry records the new AcType. Changes to

@@ -389,7 +389,7 @@ Public Class bOutwardReturn
             dreOutwardReturn = New CBSData.dOutwardReturn
             ' While rsMain is still Nothing, even an edit is saved as a new row, because there is
             ' no loaded row to change.
-            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.AddMode Then
+            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' This lookup supplies the columns NewRow needs. It also discards any record
                 ' loaded earlier.
                 Call GetRecord(0, TrnDate, BranchCode)

@@ -359,7 +359,7 @@ Public Class bPDCTransactionDet
             ' table has no rows, so FillRs writes nothing.
             If IsNothing(rsMain) Then rsMain = New DataTable
 
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.InsertMode Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' The return value is ignored; the call is made for the table it leaves in
                 ' rsMain. It may also leave the not-found message in ErrorStr.
                 GetRecord(0, 0)

@@ -223,7 +223,7 @@ Public Class bPDCTransactionDetColl
                 If bPDCTransactionDetClass.SrNo = 0 Then
                     ' New rows always start as Initiated, whatever Status was set before
                     ' saving.
-                    bPDCTransactionDetClass.Status = Enums.Status.Initiated
+                    bPDCTransactionDetClass.Status = Enums.EnumClass.Status.Initiated
                 End If
                 bPDCTransactionDetClass.FillRs(dr)
 

@@ -328,7 +328,7 @@ Public Class bPLRRate
             WorkingDate = gWorkingDateOfHO()
             ' An instance with no loaded table always takes the insert path, even in update mode.
             ' The creation history entry below is still written only for INSERTMODE.
-            If rsMain Is Nothing Or UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.INSERTMODE Then
+            If rsMain Is Nothing Or UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' The new row is built from the columns of the table this read returns. When the
                 ' read returns a row, FillProperties refills the properties from it.
                 GetRecord(0, DBNull.Value)
@@ -356,7 +356,7 @@ Public Class bPLRRate
             '
             ' Finally, bring back the changes into the Class...
             FillProperties()
-            If UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.INSERTMODE Then
+            If UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.Insert Then
                 CorrectedBranchCode = 9999
                 ' A new pattern gets one approved history entry under branch 9999 instead of
                 ' field-by-field changes.
@@ -519,7 +519,7 @@ Public Class bPLRRate
                 End If
                 ' The save uses update mode, and because blnPass or blnReject is set,
                 ' RecordChanges is not called.
-                If Me.InsertUpdateRecord(Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.UPDATEMODE) Then
+                If Me.InsertUpdateRecord(Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.Update) Then
                     PassReject = True
                 End If
                 'Update Change History
@@ -867,7 +867,7 @@ Public Class bPLRRate
                             ' 9.75.
                             .Rate1 = PLRRate + objAccount.AccountMaster.PLRMarginRate
                         End With
-                        Call objAccount.SaveInterestDetails(IIf(bRateChanged = False, Enums.EnumClass.AcAddEditEnum.ADD, Enums.EnumClass.AcAddEditEnum.EDIT), Enums.EnumClass.InterestRateTypeEnum.DEBIT, Nothing, dtWorkingDate, dtWorkingDate, False)
+                        Call objAccount.SaveInterestDetails(IIf(bRateChanged = False, Enums.EnumClass.AcAddEditEnum.ADD, Enums.EnumClass.AcAddEditEnum.Modify), Enums.EnumClass.InterestRateTypeEnum.DEBIT, Nothing, dtWorkingDate, dtWorkingDate, False)
                         ' After its rate is changed, the account's authorised flag is reset to 0.
                         objData2.executeQueryNew("Update accounts set authorised =0 where acno =" & objAccount.Acno, True, 180)
                         ' The principal due by the working date, taken from the schedule, is kept
@@ -881,7 +881,7 @@ Public Class bPLRRate
                         ' Remaining instalments are total minus paid: 60 in total with 24 paid
                         ' leaves 36.
                         iNewNoInst = objAccount.LoanDetails.NumberOfInst - objAccount.LoanDetails.PaidInstalment
-                        objAccount.LoanDetails.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.UPDATEMODE)
+                        objAccount.LoanDetails.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update)
                         ' calculation of new EMI
 
                         If Not objAccount.isValidLoanRepSchd(objAccount.Acno, iNewNoInst, decNewAdvance, _
@@ -985,7 +985,7 @@ NextAc:
                             .Amount1 = GetDecimalValue(999999999.0)
                             .Rate1 = PLRRate + objAccount.AccountMaster.PLRMarginRate
                         End With
-                        Call objAccount.SaveInterestDetails(IIf(bRateChanged = False, Enums.EnumClass.AcAddEditEnum.ADD, Enums.EnumClass.AcAddEditEnum.EDIT), Enums.EnumClass.InterestRateTypeEnum.DEBIT, Nothing, dtWorkingDate, dtWorkingDate, False)
+                        Call objAccount.SaveInterestDetails(IIf(bRateChanged = False, Enums.EnumClass.AcAddEditEnum.ADD, Enums.EnumClass.AcAddEditEnum.Modify), Enums.EnumClass.InterestRateTypeEnum.DEBIT, Nothing, dtWorkingDate, dtWorkingDate, False)
                         objData2.executeQueryNew("Update accounts set authorised =0 where acno =" & objAccount.Acno, True, 180)
                         decOverdueAmount = objAccount.LoanDetails.GetDuePrincipleFromSch(objAccount.Acno, dtWorkingDate)
                         objAccount.LoanDetails.RecPrinciple = decOverdueAmount
@@ -993,7 +993,7 @@ NextAc:
                         iActualNoOfInst = objAccount.LoanDetails.NumberOfInst
                         decActualEMI = objAccount.LoanDetails.InstalmentAmount
                         iNewNoInst = objAccount.LoanDetails.NumberOfInst - objAccount.LoanDetails.PaidInstalment
-                        objAccount.LoanDetails.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.UPDATEMODE)
+                        objAccount.LoanDetails.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update)
                         ' calculation of new EMI
 
                         If Not objAccount.isValidLoanRepSchd(objAccount.Acno, iNewNoInst, decNewAdvance, _

@@ -338,12 +338,12 @@ Public Class bPMMaster
         Dim objData As New dPMMaster, rRetVal As Boolean
         Try
             objData = New dPMMaster
-            If UpdateMode = DataUpdateEnum.dInsert Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 If rsMain Is Nothing Then
                     rsMain = New DataTable
                 End If
             End If
-            If UpdateMode = DataUpdateEnum.dInsert Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' This replaces rsMain with whatever the data layer returns for key 0. The new row
                 ' takes its columns from that table, so it must carry every column FillRs writes.
                 ' If it came back Nothing, NewRow would throw.

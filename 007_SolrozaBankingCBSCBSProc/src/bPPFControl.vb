@@ -307,12 +307,12 @@ Public Class bPPFControl
             ' CurrencyCode property. This also loads the table's columns so NewRow has every field
             ' that FillRs sets. For an update, a table loaded earlier is reused, and it must hold
             ' at least one row because the update path reads Rows(0).
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.NewRecord Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 ' When a row for CurrencyCode already exists, GetRecord copies that row into the
                 ' properties through FillProperties.
                 GetRecord()
             End If
-            If UpdateMode = DataUpdateEnum.NewRecord Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' The new row is added to the table before FillRs runs, because FillRs always
                 ' writes to Rows(0). This assumes the table came back empty for this currency.
                 dr = rsMain.NewRow

@@ -194,7 +194,7 @@ Public Class bPassBook
             ' With no table loaded, even an update request takes the add path. GetRecord(0, 0)
             ' supplies a table with the record's columns. FillRs always writes Rows(0), so the
             ' appended row is filled only when that table comes back empty.
-            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.dbAdd Then
+            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 GetRecord(0, 0)
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)

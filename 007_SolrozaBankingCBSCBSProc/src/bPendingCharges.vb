@@ -287,7 +287,7 @@ Public Class bPendingCharges
             ' Or evaluates both sides, which is harmless here. For an insert, or when nothing is
             ' loaded yet, rsMain is reloaded and a blank row is appended. An update with rsMain
             ' already loaded reuses the table from the last GetRecord.
-            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.enuInsertData Then
+            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' If this call returns a row, FillProperties runs and replaces the values the
                 ' caller set before FillRs writes them.
                 GetRecord(0)

@@ -677,7 +677,7 @@ Public Class bPensionMaster
                 rsMain = New DataTable
             End If
 
-            If UpdateMode = EnumClass.DataUpdateEnum.AddNew Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' Looking up an empty PPONo replaces rsMain with the table returned by the data
                 ' layer. FillRs needs that table's columns on the new row added next.
                 GetRecord("")
@@ -695,7 +695,7 @@ Public Class bPensionMaster
                     End If
                     Authorised = eAuthorised.correction
                 End If
-            ElseIf UpdateMode = EnumClass.DataUpdateEnum.AddNew Then
+            ElseIf UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' A new record always starts as a pending entry, whatever Authorised was set to.
                 Authorised = eAuthorised.notAuthorised
             End If

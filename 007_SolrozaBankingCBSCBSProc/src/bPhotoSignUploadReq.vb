@@ -161,7 +161,7 @@ Public Class bPhotoSignUploadReq
         Dim objExcptn As Exception
         Try
             objData = New Solroza.Banking.CBS.CBSData.dPhotoSignUploadReq()
-            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.NewMode Then
+            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 Me.GetRecord(0)
                 oRow = rsMain.NewRow()
                 rsMain.Rows.Add(oRow)

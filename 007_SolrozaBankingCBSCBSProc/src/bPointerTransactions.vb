@@ -614,14 +614,14 @@ Public Class bPointerTransactions
 
             ' "Or" evaluates both sides. A new DataTable is filled by a lookup with Auto 0, which
             ' gives rsMain the column layout for the row to be added.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Add Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' This relies on no entry having Auto 0. A returned row would be loaded over the
                 ' values the caller set, and FillRs would then write to that row.
                 GetRecord(0, mvarTrnDate, mvarBranchCode)
             End If
 
-            If UpdateMode = DataUpdateEnum.Add Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' FillRs writes Rows(0), so the appended row is the one written only when the Auto
                 ' 0 lookup returned no rows.
                 rsRow = rsMain.NewRow()

@@ -142,7 +142,7 @@ Public Class bPowerOfAttorneyPhotoSign
             ErrorStr = ""
             With New dPowerOfAttorneyPhotoSign
                 If rsMain Is Nothing Then rsMain = New DataTable
-                If UpdateMode = Enums.EnumClass.DataUpdateEnum.NewRecord Then
+                If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                     ' This loads the table shape into rsMain before the new row is added. The
                     ' caller's property values survive only because FillProperties runs just when
                     ' this call returns rows.
@@ -154,7 +154,7 @@ Public Class bPowerOfAttorneyPhotoSign
                 ' copied into OldPhoto and OldSign so that Reject can put them back. Pass and
                 ' Reject set Authorised to 1 first, so this copy is skipped there. A second edit
                 ' before authorisation stores the first edit's images as the old ones.
-                If UpdateMode = Enums.EnumClass.DataUpdateEnum.ModifyRecord AndAlso Authorised <> 1 Then
+                If UpdateMode = Enums.EnumClass.DataUpdateEnum.Update AndAlso Authorised <> 1 Then
                     Dim rsTemp As DataTable = .GetRecord(AutoNo)
                     If Not rsTemp Is Nothing AndAlso rsTemp.Rows.Count > 0 Then
                         OldPhoto = IIf(IsDBNull(rsTemp.Rows(0).Item("Photo")), Nothing, rsTemp.Rows(0).Item("Photo"))
@@ -207,7 +207,7 @@ Public Class bPowerOfAttorneyPhotoSign
             Authorised = 1
             AuthoNode = pAuthoNode
             AuthoDate = pAuthoDate
-            If Me.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.ModifyRecord) Then
+            If Me.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update) Then
 
                 UpdateChangeHistory(Branchcode, "PowerOfAttorneyPhotoSign", PowerOfAttorneyAuto, pSpr, EnumSprAction.Pass, pAuthoNode, PowerOfAttorneyAuto, 0, Nothing)
                 Return True
@@ -240,7 +240,7 @@ Public Class bPowerOfAttorneyPhotoSign
             Me.Authorised = 1
             Me.AuthoNode = pAuthoNode
             Me.AuthoDate = pAuthoDate
-            If Me.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.ModifyRecord) Then
+            If Me.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update) Then
 
 
                 UpdateChangeHistory(Branchcode, "PowerOfAttorneyPhotoSign", PowerOfAttorneyAuto, pSpr, EnumSprAction.Reject, pAuthoNode, PowerOfAttorneyAuto, 0, Nothing)

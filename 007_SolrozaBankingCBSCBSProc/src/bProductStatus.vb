@@ -172,7 +172,7 @@ Public Class bProductStatus
 
             ' When no table is loaded or a new row is wanted, GetRecord with code 0 sets rsMain
             ' for this branch and a blank row is added to it.
-            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.dupdAdd Then
+            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 GetRecord(0, BranchCode)
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)

@@ -116,7 +116,7 @@ Public Class bProfitSharingAccounts
         Dim NewRow As DataRow
         Try
             NewRow = rsMain.NewRow
-            If UpdateMode = DataUpdateEnum.UpdateMode_Add Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 NewRow("Acno") = IIf(Acno = 0, DBNull.Value, Acno)
                 NewRow("Code") = IIf(Code = 0, DBNull.Value, Code)
                 NewRow("Percentage") = IIf(Percentage = Decimal.Zero, DBNull.Value, Percentage)
@@ -165,14 +165,14 @@ Public Class bProfitSharingAccounts
             dProfitSharingAccounts = New dProfitSharingAccounts
             ' Rebuilds rsMain with the table's columns for Add, so NewRow has a schema. In Edit
             ' mode rsMain must still hold the row from GetRecord.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.UpdateMode_Add Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 Call GetRecord(0, 0)
             End If
             ' This must run before FillRsGrpBal. It compares row 0 as loaded with the new property
             ' values, and once the row is overwritten no difference is found. Entries are written
             ' before the save, so they exist even when the save returns False.
-            If UpdateMode = DataUpdateEnum.UpdateMode_Edit Then
+            If UpdateMode = DataUpdateEnum.Update Then
                 RecordChanges()
             End If
 
@@ -183,7 +183,7 @@ Public Class bProfitSharingAccounts
             Call FillProperties()
 
             ' An add writes one history entry keyed on the Auto value read back above.
-            If UpdateMode = DataUpdateEnum.UpdateMode_Add Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 Call ADDChangeHistory(9999, "ProfitSharingAccounts", "Auto", mvarAuto, _
                                         "New Auto " & Auto, Auto, 0, _
                                         CorrectedOpr, CorrectedOpr, 1, CorrectedNode, Auto, _

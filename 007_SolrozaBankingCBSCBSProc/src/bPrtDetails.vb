@@ -455,7 +455,7 @@ Public Class bPrtDetails
             ' GetRecord(0) only supplies an empty table with the right columns. This relies on
             ' code 0 returning no rows; if it returned one, FillProperties would overwrite the
             ' values the caller set.
-            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.duInsert Then
+            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 'Call the function which creates an empty recordset with no records
                 'In case of Insertion, the recordset will be created by this call
                 GetRecord(0)

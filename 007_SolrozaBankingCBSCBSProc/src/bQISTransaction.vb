@@ -233,7 +233,7 @@ Public Class bQISTransaction
             dTemp = New dQISTransaction
             WorkingDateOfHO = gWorkingDateOfHO()
 
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.enuAddNew Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' rsMain is replaced by the table returned for keys 0, 0, 0. That table must carry
                 ' every column FillRs writes, because the new row is added to it.
@@ -354,19 +354,19 @@ Public Class bQISTransaction
             PassReject = GetRecord(dblAcNo, intMth, intYr)
             ' Any other intPassReject value saves nothing and returns the GetRecord result.
             If PassReject Then
-                If intPassReject = TransactionPassRejectEnum.enuTransactionPassed Then
+                If intPassReject = TransactionPassRejectEnum.Pass Then
                     Supervisor = iSpr
                     Authorised = 1
                     blnPass = True
-                    PassReject = InsertUpdateRecord(DataUpdateEnum.enuUpdate)
-                ElseIf intPassReject = TransactionPassRejectEnum.enuTransactionRejected Then
+                    PassReject = InsertUpdateRecord(DataUpdateEnum.Update)
+                ElseIf intPassReject = TransactionPassRejectEnum.Reject Then
                     ' A rejection clears the received date, remarks and entry date so the
                     ' statement shows as not received. Authorised keeps its loaded value.
                     QISRecdDate = Nothing
                     Remarks = ""
                     TrnDate = Nothing
                     blnReject = True
-                    PassReject = InsertUpdateRecord(DataUpdateEnum.enuUpdate)
+                    PassReject = InsertUpdateRecord(DataUpdateEnum.Update)
                 End If
             End If
         Catch ex As Exception

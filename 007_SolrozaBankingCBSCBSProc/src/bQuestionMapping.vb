@@ -493,7 +493,7 @@ Public Class bQuestionMapping
 	Public Function InsertUpdateRecord(ByVal UpDateMode As EnumClass.DataUpdateEnum) As Boolean
 		Try
 			If IsNothing(rsMain) Then rsMain = New DataTable
-			If UpDateMode = EnumClass.DataUpdateEnum.INSERT_DATA_MODE Then
+			If UpDateMode = EnumClass.DataUpdateEnum.Insert Then
 				' The Boolean result is ignored, and strError may be set here. The call
 				' matters only for the table it leaves in rsMain: the new row takes that
 				' table's columns, and FillRs then needs them.

@@ -302,7 +302,7 @@ Public Class bRATINGREVISION
             ' FillRs and FillProperties only touch Rows(0). Insert therefore expects GetRecord(0)
             ' to return the column layout with no rows, so the added row becomes Rows(0). That
             ' call also sets ErrorStr to "Record not Found", and its result is ignored.
-            If (UpdateMode = DataUpdateEnum.InsertMode) Then
+            If (UpdateMode = DataUpdateEnum.Insert) Then
                 GetRecord(0)
                 rsMain.Rows.Add(rsMain.NewRow())
             End If

@@ -247,7 +247,7 @@ Public Class bRTGSBankMaster
             If rsMain Is Nothing Then rsMain = New DataTable
             ' The duplicate check uses a separate instance, so a hit does not overwrite this
             ' object's properties or rsMain. The check uses the trimmed code.
-            If UpdateMode = DataUpdateEnum.NewRecordMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 Dim BusinessDB As New bRTGSBankMaster
                 If BusinessDB.GetRecord(BankCode.Trim) Then
                     ErrorStr = "Bank Code '" & BankCode.Trim & "' already exists."

@@ -151,17 +151,17 @@ Partial Public Class bRTGSHolidayMaster
 
                 ' Add when no row exists for HolidayDate, otherwise edit the stored row.
                 If rsMain.Rows.Count = 0 Then
-                    DU = DataUpdateEnum.DataUpdate_ADD
+                    DU = DataUpdateEnum.Insert
                     rsTemprow = rsMain.NewRow
                     rsMain.Rows.Add(rsTemprow)
                 Else
                     rsTemprow = rsMain.Rows(0)
-                    DU = DataUpdateEnum.DataUpdate_EDIT
+                    DU = DataUpdateEnum.Update
                 End If
 
                 ' RecordChanges must run before FillRs: it compares the stored values in row 0
                 ' with the properties, and FillRs overwrites those values.
-                If DU = DataUpdateEnum.DataUpdate_EDIT Then
+                If DU = DataUpdateEnum.Update Then
                     RecordChanges()
                 End If
                 FillRs()
@@ -170,7 +170,7 @@ Partial Public Class bRTGSHolidayMaster
 
                 ' Only new dates get a history entry here; edits are logged per field in
                 ' RecordChanges.
-                If DU = DataUpdateEnum.DataUpdate_ADD Then
+                If DU = DataUpdateEnum.Insert Then
                     ' Record New Record in Change History
 
                     Dim lBatchBy As Integer

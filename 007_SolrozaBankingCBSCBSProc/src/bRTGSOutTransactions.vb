@@ -905,7 +905,7 @@ Public Class bRTGSOutTransactions
         Dim objData As dRTGSOutTransactions
         Try
             objData = New dRTGSOutTransactions
-            If pUpdateMode = DataUpdateEnum.Insert_1 Then
+            If pUpdateMode = DataUpdateEnum.Insert Then
                 dtMain = objData.GetDataTableForInsert()
                 myRow = dtMain.NewRow
                 ' The row is added before FillRecord because FillRecord writes to Rows(0).
@@ -1366,7 +1366,7 @@ Public Class bRTGSOutTransactions
             dtMain.Rows(0)("AuthoOpr") = pAuthoOpr
             dtMain.Rows(0)("AuthoTime") = Now
             dtMain.Rows(0)("Status") = 3
-            If iPassRej = TransactionPassRejectEnum.Reject_2 Then
+            If iPassRej = TransactionPassRejectEnum.Reject Then
                 dtMain.Rows(0)("Status") = 0
                 ' Rejected rows also get Authorised 1, so Status, not Authorised, tells a reject
                 ' (0) from a pass (3).
@@ -1420,7 +1420,7 @@ Public Class bRTGSOutTransactions
 
                 .TrnProcessType = TransProcessEnum.Transfer_Dr_5
 
-                If .InsertUpdateRecord(DataUpdateEnum.Insert_1) Then
+                If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                     ' SID keeps the scroll ID of the debit entry, and the row is later linked to
                     ' the debit, not to the credit.
                     SID = .ScrollID
@@ -1447,7 +1447,7 @@ Public Class bRTGSOutTransactions
                     .EntryTime = mvarEntryTime
                     ' If the credit insert fails, control leaves through Last, the row is not
                     ' saved, and the function returns False.
-                    If .InsertUpdateRecord(DataUpdateEnum.Insert_1) = False Then GoTo Last
+                    If .InsertUpdateRecord(DataUpdateEnum.Insert) = False Then GoTo Last
                     dtMain.Rows(0)("Authorised") = 1
                     ' The DailyScrollID of the row links to the scroll of the debit entry.
                     dtMain.Rows(0)("DailyScrollID") = SID
@@ -1520,7 +1520,7 @@ Last:
                     End If
                     .ScrollID = intScrollId
                     .TDBatchNumber = intTDBatchNumber
-                    .InsertUpdateRecord(DataUpdateEnum.Insert_1)
+                    .InsertUpdateRecord(DataUpdateEnum.Insert)
                 End With
                 GenerateChargesVouchers = True
             End If

@@ -306,7 +306,7 @@ Partial Public Class bRateMaster
 			' This is governed by the AddEdit field, not by the mode passed to
 			' InsertUpdateRecord. History is written only in correction mode with a non-zero
 			' batch number; otherwise nothing is recorded.
-			If AddEdit = EnumClass.DataUpdateEnum.CorrectionMode And Not (CorrectionBatchNumber = 0) Then
+			If AddEdit = EnumClass.DataUpdateEnum.Update And Not (CorrectionBatchNumber = 0) Then
 				Dim obj As New bChangeHistory
 				Dim result As Integer
 				' The working date passed to the history is the one fetched for this account's
@@ -343,15 +343,15 @@ Partial Public Class bRateMaster
 			' says.
 			If rsMain Is Nothing Then
 				rsMain = New DataTable
-				CurrentMode = EnumClass.DataUpdateEnum.NewDataMode
+				CurrentMode = EnumClass.DataUpdateEnum.Insert
 			End If
-			If CurrentMode = EnumClass.DataUpdateEnum.NewDataMode Then
+			If CurrentMode = EnumClass.DataUpdateEnum.Insert Then
 				' In new mode this reloads rsMain from the data layer, so the new row is built
 				' with that table's columns rather than those of the empty table made above.
 				' If a record is found, its values also overwrite the current properties.
 				GetRecord(Acno)
 			End If
-			If CurrentMode = EnumClass.DataUpdateEnum.NewDataMode Then
+			If CurrentMode = EnumClass.DataUpdateEnum.Insert Then
 				rsTmp = rsMain.NewRow()
 				rsMain.Rows.Add(rsTmp)
 			Else

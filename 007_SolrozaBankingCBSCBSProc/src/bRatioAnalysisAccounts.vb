@@ -100,7 +100,7 @@ Public Class bRatioAnalysisAccounts
         Try
             rsRow = rsMain.NewRow
 
-            If UpdateMode = DataUpdateEnum.InsertNewRecord Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' A zero Acno, Code or status is saved as DBNull, so FillProperties reads it
                 ' back as 0. FillRs, by contrast, writes status as is.
                 rsRow("Acno") = IIf(Acno = 0, DBNull.Value, Acno)
@@ -150,7 +150,7 @@ Public Class bRatioAnalysisAccounts
             dataObj = New dRatioAnalysisAccounts
             ' On insert, rsMain is always rebuilt, because FillRsRationAnalysis needs a table
             ' with Acno, Code and status columns.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.InsertNewRecord Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' Zero keys are passed; whatever the data layer returns becomes rsMain for the
                 ' new row.

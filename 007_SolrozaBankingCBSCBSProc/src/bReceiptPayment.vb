@@ -922,7 +922,7 @@ Public Class bReceiptPayment
         Try
             mydata = New Solroza.Banking.CBS.CBSData.dReceiptPayment
             ''Fill RowS and updae the table to the database
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.dAdd Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 dr = dtMain.NewRow
                 ' The reference must be assigned before FillRs copies it into the row. The
                 ' same value is then used below to stamp every detail row.
@@ -933,7 +933,7 @@ Public Class bReceiptPayment
             Call FillRs(dr)
             ''if this is insertion mode then add the record to
             ''main table
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.dAdd Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 dtMain.Rows.Add(dr)
             End If
             ''update the table
@@ -1306,7 +1306,7 @@ Public Class bReceiptPayment
                             End If
                             .TrnProcessType = Enums.EnumClass.TransProcessEnum.PassingOrRejecting
 
-                            If .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.dAdd) = False Then
+                            If .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert) = False Then
                                 Me.ErrorStr = .ErrorStr : Return False
                             End If
                             ' For a voucher with TrnType 1 and TrnSubType 2, every detail row
@@ -1347,7 +1347,7 @@ Public Class bReceiptPayment
                                 End If
                                 .TrnProcessType = Enums.EnumClass.TransProcessEnum.PassingOrRejecting
 
-                                If .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.dAdd) = False Then
+                                If .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert) = False Then
                                     Me.ErrorStr = .ErrorStr : Return False
                                 End If
 
@@ -1397,7 +1397,7 @@ Public Class bReceiptPayment
                                     End If
                                     .TrnProcessType = Enums.EnumClass.TransProcessEnum.PassingOrRejecting
 
-                                    If .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.dAdd) = False Then
+                                    If .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert) = False Then
                                         Me.ErrorStr = .ErrorStr : Return False
                                     End If
 
@@ -1442,7 +1442,7 @@ Public Class bReceiptPayment
                                     End If
                                     .TrnProcessType = Enums.EnumClass.TransProcessEnum.PassingOrRejecting
 
-                                    If .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.dAdd) = False Then
+                                    If .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert) = False Then
                                         Me.ErrorStr = .ErrorStr : Return False
                                     End If
                                 End If
@@ -1515,7 +1515,7 @@ Public Class bReceiptPayment
     ''' Uses the current RefNo, CurrencyDate and Type properties, so those must be set before
     ''' calling.
     ''' </summary>
-    Public Function GetLastNo1(ByVal TableName As String, Optional ByVal UpdateMode As Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum = Enums.EnumClass.DataUpdateEnum.dAdd) As Double
+    Public Function GetLastNo1(ByVal TableName As String, Optional ByVal UpdateMode As Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum = Enums.EnumClass.DataUpdateEnum.Insert) As Double
         Const gVSTErrorPath As String = "GetLastNo1"
         Dim mydata As New Solroza.Banking.CBS.CBSData.dReceiptPayment
         Try
@@ -1570,7 +1570,7 @@ Public Class bReceiptPayment
         Const gVSTErrorPath As String = "InsertPaymentData"
         Try
             dtCash = GetCash(CurrencyCode, OprUserId, Me.Branchcode)
-            If Mode = Enums.EnumClass.DataUpdateEnum.dAdd Then
+            If Mode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' In add mode a new detail row is always appended, even if one already exists
                 ' for this reference.
                 dtCashDtl = GetCashDetail(RefNo, CurrencyDate, bReceiptPayment.Mode.Payment, -1)
@@ -1665,7 +1665,7 @@ Public Class bReceiptPayment
                 End If
 
 
-            ElseIf Mode = Enums.EnumClass.DataUpdateEnum.dModify Then
+            ElseIf Mode = Enums.EnumClass.DataUpdateEnum.Update Then
                 ' Modify mode backs out the earlier detail row and applies the new figures. It
                 ' expects dtCash to hold a row already, because Rows(0) is read without a
                 ' check.
@@ -2122,7 +2122,7 @@ Public Class bReceiptPayment
                         .CurrencyRate = dr.Item("RATE")
                     End With
 
-                    If obCT.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.dAdd, False, 0) Then
+                    If obCT.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert, False, 0) Then
                         tdupdateScroll = obCT.MyDailyTrn.ScrollID
                         tdupdate = obCT.MyDailyTrn.TDBatchNumber
                         ' DailyAuto is the link PassRejectRecord uses to reach this cash

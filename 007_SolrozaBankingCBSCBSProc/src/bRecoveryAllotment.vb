@@ -200,7 +200,7 @@ Public Class bRecoveryAllotment
             If IsNothing(rsMain) Then
                 rsMain = New DataTable()
             End If
-            If UpDateMode = DataUpdateEnum.dAdd Then
+            If UpDateMode = DataUpdateEnum.Insert Then
                 ' Loads the table for key 0 so that NewRow below has its columns. The Boolean
                 ' result is not used. If that table is empty, the new row becomes Rows(0), the row
                 ' FillRs fills.

@@ -243,7 +243,7 @@ Public Class bRegionCreditLine
             ErrorString = ""
             Dim strTemp As Short
             'Note that the first parameter is an enum type       
-            If UpdateMode = DataUpdateEnum.eInsertDataMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' Key 0,0 is used to get a table with the right columns. This depends on that key
                 ' matching no row, because a match would run FillProperties and overwrite the
@@ -251,7 +251,7 @@ Public Class bRegionCreditLine
                 Call GetRecord(0, 0, strTemp)
                 rsRow = rsMain.NewRow()
                 rsMain.Rows.Add(rsRow)
-            ElseIf UpdateMode = DataUpdateEnum.eUpdateDataMode Or Not rsMain Is Nothing Then
+            ElseIf UpdateMode = DataUpdateEnum.Update Or Not rsMain Is Nothing Then
                 rsMain = New DataTable
                 ' The row is reloaded without FillProperties so the caller's property values are
                 ' not overwritten before FillRs.
@@ -265,7 +265,7 @@ Public Class bRegionCreditLine
 
             If InsertUpdateRecord = False Then
                 'Raise an Error message
-                If UpdateMode = DataUpdateEnum.eInsertDataMode Then
+                If UpdateMode = DataUpdateEnum.Insert Then
                     ErrorString = ErrorString + String.Format(GetBusinessMessage(BusinessResource.CustomerResource, "CustMsg0047"), Me.BankCrlineNo)
                 Else
                     ErrorString = ErrorString + String.Format(GetBusinessMessage(BusinessResource.CustomerResource, "CustMsg0048"), Me.BankCrlineNo)
@@ -276,17 +276,17 @@ Public Class bRegionCreditLine
                 ' the stored line number and amount.
                 Call FillProperties()
 
-                If UpdateMode = DataUpdateEnum.eInsertDataMode Then
+                If UpdateMode = DataUpdateEnum.Insert Then
                     ' A new allocation is not yet authorised, so its amount is added to the bank
                     ' line's shadow usage only. Example: a line of 1000 with 300 used and 100
                     ' shadow becomes 300 used and 350 shadow for an allocation of 250.
                     InsertUpdateRecord = UpdateBankCreditLine(Me.BankCrlineNo)
                 End If
-                If UpdateMode = DataUpdateEnum.eUpdateDataMode Then
+                If UpdateMode = DataUpdateEnum.Update Then
                     ' Only when the caller sets this flag does an update also move the amount from
                     ' shadow to used, in the same way as PassCrLine.
                     If pblToUpdateBankCrLine = True Then
-                        InsertUpdateRecord = UpdateBankCrLineForAutho(TransactionPassRejectEnum.ePass)
+                        InsertUpdateRecord = UpdateBankCrLineForAutho(TransactionPassRejectEnum.Pass)
                     End If
                 End If
 
@@ -418,7 +418,7 @@ Public Class bRegionCreditLine
                 End If
                 ' The region row is saved before the bank line moves the amount from shadow to
                 ' used. If that second step fails, the row stays authorised.
-                PassCrLine = UpdateBankCrLineForAutho(TransactionPassRejectEnum.ePass)
+                PassCrLine = UpdateBankCrLineForAutho(TransactionPassRejectEnum.Pass)
                 If PassCrLine = True Then
 
                 Else
@@ -461,7 +461,7 @@ Public Class bRegionCreditLine
                 lobjBase = New dRegionCreditLine
                 ' The bank line is changed before the region row is saved. This call's result is
                 ' replaced by the save result on the next line.
-                s = UpdateBankCrLineForAutho(TransactionPassRejectEnum.eReject)
+                s = UpdateBankCrLineForAutho(TransactionPassRejectEnum.Reject)
                 s = lobjBase.InsertUpdateRecord(rsMain)
                 If Not s Then
                     ErrorString = GetBusinessMessage(BusinessResource.CustomerResource, "CustMsg0090")
@@ -496,10 +496,10 @@ Public Class bRegionCreditLine
             lBankLine = New bBankCreditLine
             If lBankLine.GetRecord(Me.BankCrlineNo) Then
                 lBankLine.ShadowUsedAmt = lBankLine.ShadowUsedAmt - Me.Amount
-                If intPassRej = TransactionPassRejectEnum.ePass Then
+                If intPassRej = TransactionPassRejectEnum.Pass Then
                     lBankLine.UsedAmount = lBankLine.UsedAmount + Me.Amount
                 End If
-                If lBankLine.InsertUpdateRecord(DataUpdateEnum.eUpdateDataMode) = False Then
+                If lBankLine.InsertUpdateRecord(DataUpdateEnum.Update) = False Then
                     UpdateBankCrLineForAutho = False
                     ErrorString = "Bank Credit Line Not Updated"
                     Exit Function
@@ -532,7 +532,7 @@ Public Class bRegionCreditLine
             If lobjBankCreditLine.GetRecord(intBankCrLineNo) Then
                 lobjBankCreditLine.ShadowUsedAmt = lobjBankCreditLine.ShadowUsedAmt + Amount
 
-                UpdateBankCreditLine = lobjBankCreditLine.InsertUpdateRecord(DataUpdateEnum.eUpdateDataMode)
+                UpdateBankCreditLine = lobjBankCreditLine.InsertUpdateRecord(DataUpdateEnum.Update)
             Else
                 UpdateBankCreditLine = False
                 ErrorString = GetBusinessMessage(BusinessResource.CustomerResource, "CustMsg0091")

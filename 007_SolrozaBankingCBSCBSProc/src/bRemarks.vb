@@ -140,13 +140,13 @@ Public Class bRemarks
             With New dRemarks()
                 ' rsMain supplies the columns for a new row, so it is reloaded through GetRecord
                 ' with key 0 before a row is added.
-                If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.NewRecord Then
+                If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                     'Make a new record..
                     GetRecord(mvarBranchCode, 0)
                 End If
                 'DataUpdation
                 
-                If UpdateMode = DataUpdateEnum.NewRecord Then
+                If UpdateMode = DataUpdateEnum.Insert Then
                     dr = rsMain.NewRow
                     rsMain.Rows.Add(dr)
                 Else

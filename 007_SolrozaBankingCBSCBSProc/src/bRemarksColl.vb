@@ -189,7 +189,7 @@ Public Class bRemarksColl
                         objRemark.Remarks = .Item(intCount).Remarks
                         objRemark.rType = .Item(intCount).rType
                         objRemark.Status = .Item(intCount).Status
-                        objRemark.InsertUpdateRecord(DataUpdateEnum.InsertUpdates)
+                        objRemark.InsertUpdateRecord(DataUpdateEnum.InsertUpdate)
 
                         If RecordChanges Then
                             If .Item(intCount).Remarks <> objRemarks.mcolRemarks.Item(intCount).Remarks Then
@@ -197,7 +197,7 @@ Public Class bRemarksColl
                             End If
 
                             If .Item(intCount).rType <> objRemarks.mcolRemarks.Item(intCount).rType Then
-                                objChangeHistory.AddChanges(.Item(intCount).BranchCode, intRunNo, "Remarks", "Type", objRemarks.mcolRemarks.Item(intCount).rType, "Old Remark Type : " & gStatisticsDescr(spStatictics.spstRemtype, objRemarks.mcolRemarks.Item(intCount).rType), .Item(intCount).rType, "New Remark Type : " & gStatisticsDescr(spStatictics.spstRemtype, .Item(intCount).rType), .Item(intCount).Acno, 0, objNewRec, lngUserID, , , , , objRemark.Auto)
+                                objChangeHistory.AddChanges(.Item(intCount).BranchCode, intRunNo, "Remarks", "Type", objRemarks.mcolRemarks.Item(intCount).rType, "Old Remark Type : " & gStatisticsDescr(Enums.iEnumClass.spStatictics.spstRemtype, objRemarks.mcolRemarks.Item(intCount).rType), .Item(intCount).rType, "New Remark Type : " & gStatisticsDescr(Enums.iEnumClass.spStatictics.spstRemtype, .Item(intCount).rType), .Item(intCount).Acno, 0, objNewRec, lngUserID, , , , , objRemark.Auto)
                             End If
 
                             If .Item(intCount).Status <> objRemarks.mcolRemarks.Item(intCount).Status Then
@@ -217,7 +217,7 @@ Public Class bRemarksColl
                     objRemark.Remarks = .Item(intCount).Remarks
                     objRemark.rType = .Item(intCount).rType
                     objRemark.Status = .Item(intCount).Status
-                    objRemark.InsertUpdateRecord(DataUpdateEnum.InsertOnly)
+                    objRemark.InsertUpdateRecord(DataUpdateEnum.Insert)
 
                     If RecordChanges Then
                         objChangeHistory.AddChanges(.Item(intCount).BranchCode, intRunNo, "Remarks", "Status", "New Record", "New Record", "New Record", "Remarks:" & objRemark.Remarks, .Item(intCount).Acno, 0, objNewRec, lngUserID, , , , , objRemark.Auto)

@@ -566,13 +566,13 @@ Partial Public Class bRemitBrParameters
             objData = New CBSData.dRemitBrParameters
             ' Or evaluates both operands. That is harmless here because neither side has side
             ' effects.
-            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.NewDataMode Then
+            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' Reloads using the current BranchCode, RemitType and AccountCode as the key. In
                 ' new mode, no row is expected to exist for that key.
                 GetRecord(BranchCode, RemitType, AccountCode)
             End If
 
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.NewDataMode Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' NewRow takes the schema from the fetched table, so the column names FillRs
                 ' writes to are present.
                 dr = rsMain.NewRow()
@@ -589,7 +589,7 @@ Partial Public Class bRemitBrParameters
             FillRs()
             ' The data layer receives the whole table and decides the insert or update from it.
             Ret = objData.InsertUpdateRecord(rsMain)
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.NewDataMode Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' A new record gets a single summary history line, not per-field entries. It is
                 ' written after the save call. Per-field logging happens only on edits, in
                 ' RecordChanges.

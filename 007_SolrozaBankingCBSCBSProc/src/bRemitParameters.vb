@@ -441,14 +441,14 @@ Partial Public Class bRemitParameters : Inherits BusinessCommon
             ' A new record, or an object never loaded, first gets rsMain from the head-office
             ' table (branch 0), so there is a table to add a row to. If a row already exists for
             ' the key, GetRecord also overwrites the properties from it.
-            If (rsMain Is Nothing Or UpdateMode = DataUpdateEnum.NewRecord) And Not UpdateMode = DataUpdateEnum.DeleteOldRecord Then
+            If (rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert) And Not UpdateMode = DataUpdateEnum.Delete Then
                 GetRecord(0, RemitType, AccountCode)
             End If
             If RemitBrParam.BranchCode = 0 Then
-                If (UpdateMode = DataUpdateEnum.NewRecord) Then
+                If (UpdateMode = DataUpdateEnum.Insert) Then
                     ' Adds the blank row that FillRs fills on the next step.
                     rsMain.Rows.Add(rsMain.NewRow)
-                ElseIf UpdateMode = DataUpdateEnum.DeleteOldRecord Then
+                ElseIf UpdateMode = DataUpdateEnum.Delete Then
                     ' The stored row is read again so that RecordChanges compares the database
                     ' values with the current properties. This must happen before FillRs, which
                     ' overwrites that row with the new values.
@@ -460,7 +460,7 @@ Partial Public Class bRemitParameters : Inherits BusinessCommon
                 FillRs()
                 blnOK = dRemitParam.InsertUpdateRecord(rsMain)
             End If
-            If UpdateMode = DataUpdateEnum.NewRecord Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' This history entry is written under branch 9999 for every NewRecord save,
                 ' whether or not the save succeeds and whichever table is written. Example text:
                 ' type 1 with account 12345 gives "New Type and Account 1-12345".

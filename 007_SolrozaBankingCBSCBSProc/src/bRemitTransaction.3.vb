@@ -44,11 +44,11 @@ Partial Public Class bRemitTransaction
             ' path below.
             If OperationType = EnumClass.RemitTransOperationType.DDCopyEntry Or OperationType = EnumClass.RemitTransOperationType.DDDuplicateLetter Then
                 InsertUpdateRecord = DuplicateInsUpdRec(UpdateMode)
-                If UpdateMode = EnumClass.DataUpdateEnum.eAddNew Then
+                If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                     ' The service tax log is written only for new entries with voucher info set,
                     ' whatever the save returned. The same rule is repeated in each branch below.
                     If CalcServiceTaxVchInfo <> "" Then
-                        ApplyServiceTaxLog(EnumClass.DataUpdateEnum.eAddNew)
+                        ApplyServiceTaxLog(EnumClass.DataUpdateEnum.Insert)
                     End If
                 End If
             ElseIf OperationType = EnumClass.RemitTransOperationType.DDLost Or OperationType = EnumClass.RemitTransOperationType.DDFoundInventory Or _
@@ -56,9 +56,9 @@ Partial Public Class bRemitTransaction
                 OperationType = EnumClass.RemitTransOperationType.BCPOStopPay Or OperationType = EnumClass.RemitTransOperationType.BCPOFoundInventory Or _
                 OperationType = EnumClass.RemitTransOperationType.BCPOPaidInventory Or OperationType = EnumClass.RemitTransOperationType.BCPOPaidLost Then
                 InsertUpdateRecord = LostInsUpdRec(UpdateMode)
-                If UpdateMode = EnumClass.DataUpdateEnum.eAddNew Then
+                If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                     If CalcServiceTaxVchInfo <> "" Then
-                        ApplyServiceTaxLog(EnumClass.DataUpdateEnum.eAddNew)
+                        ApplyServiceTaxLog(EnumClass.DataUpdateEnum.Insert)
                     End If
                 End If
             Else
@@ -80,7 +80,7 @@ Partial Public Class bRemitTransaction
                         Exit Function
                     End If
                 End If
-                If UpdateMode = EnumClass.DataUpdateEnum.eAddNew Then
+                If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                     ' This looks up the row with the BC parameter for both instrument types. For a
                     ' DD, the draft details are loaded afterwards by FetchDdDetails.
                     GetRecord(BranchCode, InstrumentNumber, InstrumentDate, EnumClass.RemittanceParam.BC, "", "")
@@ -113,13 +113,13 @@ Partial Public Class bRemitTransaction
                         Dim objToken As New bTokenMaster
                         If objToken.GetRecord(BranchCode, TokenNo) = True Then
                             objToken.Status = 1 'Used
-                            objToken.InsertUpdateRecord(EnumClass.DataUpdateEnum.eUpdate)
+                            objToken.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                         End If
                     ElseIf TokenNo.Trim.ToString <> "" AndAlso OperationType = EnumClass.RemitTransOperationType.Cancellation Then
                         Dim objToken As New bTokenMaster
                         If objToken.GetRecord(BranchCode, TokenNo) = True Then
                             objToken.Status = 0 'NotYet Used
-                            objToken.InsertUpdateRecord(EnumClass.DataUpdateEnum.eUpdate)
+                            objToken.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                         End If
                     End If
                 End If
@@ -210,9 +210,9 @@ Partial Public Class bRemitTransaction
                         End If
                     End If
                 End If
-                If UpdateMode = EnumClass.DataUpdateEnum.eAddNew Then
+                If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                     If CalcServiceTaxVchInfo <> "" Then
-                        ApplyServiceTaxLog(EnumClass.DataUpdateEnum.eAddNew)
+                        ApplyServiceTaxLog(EnumClass.DataUpdateEnum.Insert)
                     End If
                 End If
                 ' The return value reflects only objData.InsertUpdateRecord. Callers must inspect
@@ -231,7 +231,7 @@ Partial Public Class bRemitTransaction
             Dim WorkingDate As Date = FetchWorkingDate(BranchCode)
             ' New duplicate entries look up the existing record first. DD lookups include the
             ' alpha series and BC lookups do not.
-            If UpdateMode = EnumClass.DataUpdateEnum.eAddNew Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 If DDBCType = EnumClass.RemittanceParam.BC Then
                     GetRecord(BranchCode, InstrumentNumber, InstrumentDate, EnumClass.RemittanceParam.BC, "", "")
                 ElseIf DDBCType = EnumClass.RemittanceParam.DD Then
@@ -291,7 +291,7 @@ Partial Public Class bRemitTransaction
         Try
             Dim blnResult As Boolean
             Dim objData As New dRemitTransaction
-            If UpdateMode = EnumClass.DataUpdateEnum.eAddNew Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 If DDBCType = EnumClass.RemittanceParam.BC Then
                     GetRecord(BranchCode, InstrumentNumber, InstrumentDate, EnumClass.RemittanceParam.BC, "", "")
                 ElseIf DDBCType = EnumClass.RemittanceParam.DD Then
@@ -394,14 +394,14 @@ Partial Public Class bRemitTransaction
                     Exit Function
                 Else
                     If SetUpdateMode = True Then
-                        If .InsertUpdateRecord(EnumClass.DataUpdateEnum.eAddNew) = False Then
+                        If .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert) = False Then
                             ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg1283")
                             fMarkDDLost = False
                             Exit Function
                         End If
                     Else
                         If .GetRecord(InstrumentAlpha, InstrumentNumber, DDBCType, Nothing) = True Then
-                            If .InsertUpdateRecord(EnumClass.DataUpdateEnum.eUpdate) = False Then
+                            If .InsertUpdateRecord(EnumClass.DataUpdateEnum.Update) = False Then
                                 ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg1283")
                                 fMarkDDLost = False
                                 Exit Function
@@ -456,7 +456,7 @@ Partial Public Class bRemitTransaction
                             End If
                         End If
                     End If
-                    If .InsertUpdateRecord(EnumClass.DataUpdateEnum.eUpdate) = True Then
+                    If .InsertUpdateRecord(EnumClass.DataUpdateEnum.Update) = True Then
                         ' The daily transaction is marked only for accepted cancellations,
                         ' revalidations and duplicate letters. It uses the PO record's own
                         ' TrnDate, Status and Auto_Renamed, so the update above must run first.

@@ -407,7 +407,7 @@ Partial Public Class bRemitTransaction
                     ' Only DDs get a payment date on cancellation. The concatenation turns the
                     ' working date into text before it is assigned.
                     mTrnRemitDetails.PaymentDate = vWorkingDate & " "
-                    mTrnRemitDetails.InsertUpdateRecord(DataUpdateEnum.ModeUpdate)
+                    mTrnRemitDetails.InsertUpdateRecord(DataUpdateEnum.Update)
                 End If
                 ' The payable reversal voucher is generated only for instruments that are not
                 ' for a constituent bank.
@@ -554,7 +554,7 @@ Partial Public Class bRemitTransaction
                 ' the monthly one.
                 If mDTrnREmit.GetRecord(BranchCode, InstrumentDate, lOrgAutoID) Then
                     mDTrnREmit.Status = 1
-                    If mDTrnREmit.InsertUpdateRecord(DataUpdateEnum.ModeUpdate) Then
+                    If mDTrnREmit.InsertUpdateRecord(DataUpdateEnum.Update) Then
                         fDiscardOrgEntry = True
                     Else
                         ' The transaction's own error text is kept and tagged with this

@@ -134,7 +134,7 @@ Partial Public Class bRemitTransaction
                         .BranchCode = BranchCode
                         .TrnProcessType = EnumClass.TransProcessEnum.Remittance
 
-                        If .InsertUpdateRecord(EnumClass.DataUpdateEnum.InsertData) Then
+                        If .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert) Then
 
                             ' Only the commission credit is recorded for income leakage, under
                             ' code 33.
@@ -361,7 +361,7 @@ Partial Public Class bRemitTransaction
                         .BranchCode = BranchCode
                         .TrnProcessType = EnumClass.TransProcessEnum.Remittance
 
-                        If .InsertUpdateRecord(EnumClass.DataUpdateEnum.InsertData) Then
+                        If .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert) Then
 
                             'Updation In Commission and Charges Paid Amount Entry for Income Lekage 
                             If vLoopCounter = 3 And ChargeAmount > 0 Then
@@ -434,7 +434,7 @@ Partial Public Class bRemitTransaction
                     .Favouring = Favouring
                     .Status = 0
                     .PrintedStatus = 0
-                    blnResult = .InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateData)
+                    blnResult = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                     ' A failed update appends Msg1317 to ErrorStr, then throws so the catch wraps
                     ' it.
                     If Not blnResult Then
@@ -482,7 +482,7 @@ Partial Public Class bRemitTransaction
                     .LastRemitTransNo = lLastBillTransNo
                     ' The read and the update are separate calls, so concurrent callers get
                     ' distinct numbers only if an enclosing transaction serialises them.
-                    lResult = .InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateData)
+                    lResult = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
 
                     If lResult = True Then
                         fGetLastRemitTransNo = lLastBillTransNo

@@ -297,7 +297,7 @@ Public Class bRepoRate : Inherits BusinessCommon
 			objdRepo = New dREPORate
                vWorkingDate = gWorkingDateOfHO()
 			' A new record is built whenever nothing is loaded yet, even in edit mode.
-			If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.mdlNEWMode Then
+			If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
 				' Loads rsMain only to get a table whose NewRow has the record's columns. The
 				' caller's values survive only when this finds no row, since a match runs
 				' FillProperties over them.
@@ -329,7 +329,7 @@ Public Class bRepoRate : Inherits BusinessCommon
                ' Reloads the properties from row 0 after the save, so any value the data layer
                ' put back into rsMain becomes visible.
                FillProperties()
-               If UpdateMode = Enums.EnumClass.DataUpdateEnum.mdlNEWMode Then
+               If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                    ' Overwrites any branch code the caller set.
                    CorrectedBranchCode = 9999
                    ' A new record gets a single history entry for PLRNo instead of the
@@ -380,7 +380,7 @@ Public Class bRepoRate : Inherits BusinessCommon
 				' True.
 				If UpdateRateChange = True Then
 					blnRateUpdate = True
-					UpdateRateChange = Me.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.mdlNEWMode)
+					UpdateRateChange = Me.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert)
 				End If
 			End If
 		Catch excep As Exception
@@ -464,7 +464,7 @@ Public Class bRepoRate : Inherits BusinessCommon
 			' nothing is done and True is returned.
 			PassReject = True
 			If GetRecord(intPlrNo, vStartDate) Then
-				If intPassReject = Enums.EnumClass.TransactionPassRejectEnum.mPass Then
+				If intPassReject = Enums.EnumClass.TransactionPassRejectEnum.Pass Then
 					blnPass = True
 					Supervisor = iSpr
 					Authorised = 1
@@ -493,7 +493,7 @@ Public Class bRepoRate : Inherits BusinessCommon
 				End If
 				' Runs for every outcome, including after a delete, writing the current
 				' properties back through row 0 of rsMain.
-				If InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.mdlEditMode) Then
+				If InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update) Then
 					PassReject = True
 				End If
 				' Logs 1 for pass and 0 for reject; the supervisor and AuthoNode come from the

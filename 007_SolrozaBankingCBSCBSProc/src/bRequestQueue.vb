@@ -598,8 +598,8 @@ EXITPROC:
             ' Add mode always reloads with code 0. When no row has code 0, GetRecord returns early
             ' without calling FillProperties. That gives rsMain the table columns NewRow needs and
             ' leaves the property values the caller has set untouched.
-            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.UpdateMode_Add Then GetRecord(0)
-            If UpdateMode = EnumClass.DataUpdateEnum.UpdateMode_Add Then
+            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Insert Then GetRecord(0)
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' The new row is added to the table loaded for code 0. FillRs always writes
                 ' Rows(0), so this row is the one filled only while that load returned no rows.
                 dr = rsMain.NewRow

@@ -102,7 +102,7 @@ Public Class bReseachcodeAcMapping
         Try
 
 
-            If UpdateMode = DataUpdateEnum.NewRecord Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 If rsMain Is Nothing Then rsMain = New DataTable
             End If
 

@@ -271,11 +271,11 @@ Public Class bReturnInwardChqTrn
             ' New mode always reloads rsMain through GetRecord(0) so the new row has a table
             ' to go into. An edit without an earlier GetRecord also ends up here, so the edit
             ' then works on whatever row GetRecord(0) returned.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.NewDataMode Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 Call GetRecord(0)
             End If
 
-            If UpdateMode = DataUpdateEnum.NewDataMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 dr = rsMain.NewRow()
                 rsMain.Rows.Add(dr)
             Else

@@ -272,7 +272,7 @@ Public Class bReturnedPost
             If rsMain Is Nothing Or UpdateMode = 1 Then GetRecord(0)
             ' FillRs fills row 0. The added row gets the values only when it is row 0, i.e. when
             ' the reloaded table is empty.
-            If UpdateMode = DataUpdateEnum.NewRecord Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 dr = rsMain.NewRow()
                 rsMain.Rows.Add(dr)
             Else
@@ -346,7 +346,7 @@ Public Class bReturnedPost
                 ' Now is the local clock of the machine running this code.
                 ReturnAuthoDate = Now
                 If intPassRej = TransactionPassRejectEnum.Reject Then Status = 9
-                Return InsertUpdateRecord(DataUpdateEnum.UpdateMode)
+                Return InsertUpdateRecord(DataUpdateEnum.Update)
             End If
         Catch ex As Exception
             Throw VSTLError(ex, "PassRejectForReturnPost", gModuleName)
@@ -370,7 +370,7 @@ Public Class bReturnedPost
                     ' ReverseAuthorised are left as they are.
                     ReversalRemarks = "" : ReverseEntryDate = DBNull.Value : ReverseEntryOpr = 0
                 End If
-                Return InsertUpdateRecord(DataUpdateEnum.UpdateMode)
+                Return InsertUpdateRecord(DataUpdateEnum.Update)
             End If
         Catch ex As Exception
             Throw VSTLError(ex, "PassRejectForReversePost", gModuleName)
@@ -385,7 +385,7 @@ Public Class bReturnedPost
         Try
             If GetRecord(pAutoNo) Then
                 ReversalRemarks = pRevRemarks : ReverseEntryOpr = pOpr : ReverseEntryDate = Now
-                Return InsertUpdateRecord(DataUpdateEnum.UpdateMode)
+                Return InsertUpdateRecord(DataUpdateEnum.Update)
             End If
         Catch ex As Exception
             Throw VSTLError(ex, "MarkEntryAsReverse", gModuleName)

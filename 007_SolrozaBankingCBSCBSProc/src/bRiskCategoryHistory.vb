@@ -250,7 +250,7 @@ Public Class bRiskCategoryHistory
     Public Function InsertUpdateRecord(ByRef UpdateMode As Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum) As Boolean
         Try
             Dim objData As New CBSData.dRiskCategoryHistory
-            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.NewMode Then
+            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' The lookup by -1 is used to give rsMain the table's columns, so the new row
                 ' below has every field that FillRs sets by name.
@@ -266,7 +266,7 @@ Public Class bRiskCategoryHistory
             FillProperties()
             ' The last number is updated only after a successful save in NewMode, never on an
             ' edit.
-            If InsertUpdateRecord = True And UpdateMode = Enums.EnumClass.DataUpdateEnum.NewMode Then
+            If InsertUpdateRecord = True And UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 objData.UpdateLastAutoNo(mvarAutoNo, mvarAcNo)
             End If
 

@@ -230,7 +230,7 @@ Public Class bRiskCategoryParameters
             ' In new mode rsMain is reloaded through GetRecord so that NewRow gets the columns the
             ' data layer returns; its result is ignored. If that call finds a row, FillProperties
             ' overwrites the values the caller set, and FillRs writes into Rows(0).
-            If (rsMain Is Nothing) Or UpdateMode = DataUpdateEnum.NewDataMode Then
+            If (rsMain Is Nothing) Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord("", 0)
                 Dim rsNewRow As DataRow
@@ -247,10 +247,10 @@ Public Class bRiskCategoryParameters
             InsertUpdateRecord = rsData.InsertUpdateRecord(rsMain)
             ' The "autono" read here is the value in the row after the data layer saved it. Val of
             ' the value joined with "" turns DBNull into 0.
-            If UpdateMode = DataUpdateEnum.NewDataMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' A branch code of 0 becomes 9999 and stays set on this instance for later calls.
                 If CorrectedBranchCode = 0 Then CorrectedBranchCode = CInt(9999)
-                ADDChangeHistory(CorrectedBranchCode, "RiskCategoryParameters", "autono", Val(rsMain.Rows(0).Item("autono") & ""), "New Auto " & Val(rsMain.Rows(0).Item("autono") & ""), Val(rsMain.Rows(0).Item("autono") & ""), 0, Operator_Renamed, Operator_Renamed, CShort(DataUpdateEnum.NewDataMode), CShort(CorrectedNode), Val(rsMain.Rows(0).Item("autono") & ""), CDec(0), Nothing, Nothing, 0)
+                ADDChangeHistory(CorrectedBranchCode, "RiskCategoryParameters", "autono", Val(rsMain.Rows(0).Item("autono") & ""), "New Auto " & Val(rsMain.Rows(0).Item("autono") & ""), Val(rsMain.Rows(0).Item("autono") & ""), 0, Operator_Renamed, Operator_Renamed, CShort(DataUpdateEnum.Insert), CShort(CorrectedNode), Val(rsMain.Rows(0).Item("autono") & ""), CDec(0), Nothing, Nothing, 0)
             End If
             rsData = Nothing
         Catch ex As Exception
@@ -521,7 +521,7 @@ Public Class bRiskCategoryParameters
                             ' Both debit and credit categories are written back, including a side
                             ' that did not change.
                             If recordChanged Then
-                                If bizRiskHistory.InsertUpdateRecord(DataUpdateEnum.NewDataMode) Then
+                                If bizRiskHistory.InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                     rsMaster.Rows(0).Item(("RiskCategory")) = bizRiskHistory.NewDrRiskCategory
                                     rsMaster.Rows(0).Item(("RiskCategoryCr")) = bizRiskHistory.NewCrRiskCategory
                                     dAccountMaster.InsertUpdateRecord(rsMaster)

@@ -412,7 +412,7 @@ Public Class bSafeCustody
             If IsValid() = False Then Exit Function
 
             If rsMain Is Nothing Then rsMain = New DataTable
-            If UpdateMode = DataUpdateEnum.enuInsertData Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' Fetching branch 0, receipt 0 loads the table's column layout. When it returns no
                 ' row, FillProperties is skipped, the values the caller set stay in place, and
                 ' FillRs writes them into the new blank row.
@@ -510,7 +510,7 @@ Public Class bSafeCustody
                     ' The authorisation is saved before any voucher is generated, and vouchers are
                     ' posted only when that save succeeds. The result then comes from the posting
                     ' step.
-                    If Me.InsertUpdateRecord(DataUpdateEnum.enuUpdateData) Then
+                    If Me.InsertUpdateRecord(DataUpdateEnum.Update) Then
                         Return genCustodyChages(pNodeId, NotifyMsg)
                     Else
                         ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0038") & "|"
@@ -555,7 +555,7 @@ Public Class bSafeCustody
                 ElseIf Me.IsValid Then
                     Me.DelSupervisor = pSupervisor
                     Me.DelAuthorised = 1
-                    If Me.InsertUpdateRecord(DataUpdateEnum.enuUpdateData) Then
+                    If Me.InsertUpdateRecord(DataUpdateEnum.Update) Then
                         Return True
                     End If
                 End If
@@ -576,7 +576,7 @@ Public Class bSafeCustody
                 ' checks, so the save depends on those receipt fields. The delivery fields
                 ' themselves are kept as stored.
                 Me.Delivered = 0
-                lblnRtn = Me.InsertUpdateRecord(DataUpdateEnum.enuUpdateData)
+                lblnRtn = Me.InsertUpdateRecord(DataUpdateEnum.Update)
             Else
                 ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0028")
             End If
@@ -723,7 +723,7 @@ Public Class bSafeCustody
                     ' Service-tax details travel only on the party voucher; they are cleared for
                     ' the credit leg below.
                     .ServiceTaxVoucherInfo = ServiceTaxVoucherInfo
-                    If .InsertUpdateRecord(DataUpdateEnum.enuInsertData) Then
+                    If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                         sRtnMsg = "Dr Trf Voucher Generated For Party, Trans# " & .TrnAuto
                         ' TrnAuto is reset before the same object is reused for the credit leg.
                         ' Every field not set below (branch, date, amount, operator, nodes)
@@ -734,7 +734,7 @@ Public Class bSafeCustody
                         .CrDr = 3
                         .Particulars = "Custody Charges For A/c:" & Me.AcNo
                         .ServiceTaxVoucherInfo = ""
-                        If .InsertUpdateRecord(DataUpdateEnum.enuInsertData) Then
+                        If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                             ' When Pass is the caller, sRtnMsg is the NotifyMsg field itself,
                             ' passed by reference. Me.NotifyMsg therefore already holds the
                             ' debit-voucher message at this point, and the credit-voucher message

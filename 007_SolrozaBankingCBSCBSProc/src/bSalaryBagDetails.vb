@@ -340,7 +340,7 @@ Public Class bSalaryBagDetails
             If (rsMain Is Nothing) Then
                 rsMain = New DataTable
             End If
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.NewRecord Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 GetRecordByAuto(0)
                 rsMain.Rows.Add(rsMain.NewRow)
             End If

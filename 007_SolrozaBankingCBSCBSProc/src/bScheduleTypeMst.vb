@@ -225,7 +225,7 @@ Public Class bScheduleTypeMst
             End If
             ' GetRecord(0) is called only to make rsMain the table the data layer returns, so the
             ' new row gets its columns. Its False result for "no records" is ignored on purpose.
-            If UpdateMode = EnumClass.DataUpdateEnum.Add Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 GetRecord(0)
                 rsMain.Rows.Add(rsMain.NewRow())
             End If
@@ -245,7 +245,7 @@ Public Class bScheduleTypeMst
             End If
             ' A new record is logged as a single history entry keyed by its saved Code. This uses
             ' EntryOpr and EntryNode rather than the Corrected values.
-            If UpdateMode = EnumClass.DataUpdateEnum.Add Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ADDChangeHistory(9999, "scheduletypemst", "Code", CStr(Code), "New Code " & CStr(Code), Code, 0, EntryOpr, EntryOpr, 1, EntryNode, Code, 0)
             End If
         Catch excp As Exception

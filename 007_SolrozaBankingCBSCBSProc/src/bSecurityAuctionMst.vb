@@ -588,7 +588,7 @@ Public Class bSecurityAuctionMst
             ' FillRs always writes row 0, so the appended row receives the values only when
             ' the table was empty before this line. Whether NewRow works depends on the
             ' columns set up above.
-            If UpdateMode = DataUpdateEnum.ModeAddNew Then RsMain.Rows.Add(RsMain.NewRow())
+            If UpdateMode = DataUpdateEnum.Insert Then RsMain.Rows.Add(RsMain.NewRow())
 
             ' Must run after the row is added and before the data layer call, so that the
             ' table passed on holds the current field values.

@@ -227,7 +227,7 @@ Public Class bSecurityCaption
             rsMain = New DataTable
         End If
 
-        If UpdateMode = DataUpdateEnum.InsertMode Then
+        If UpdateMode = DataUpdateEnum.Insert Then
             ' The table from this lookup supplies the columns that NewRow needs. FillRs then
             ' writes the property values into row 0.
             Call Me.GetRecord(0, 0)

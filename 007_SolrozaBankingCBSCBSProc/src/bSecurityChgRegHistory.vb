@@ -248,11 +248,11 @@ Public Class bSecurityChgRegHistory
 
             ' Nothing passed to an Integer parameter becomes 0, so this loads rsMain by key 0.
             ' In add mode the new row is then appended to that table.
-            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.AddMode Then
+            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 GetRecord(Nothing)
             End If
 
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.AddMode Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)
             Else
@@ -327,7 +327,7 @@ Public Class bSecurityChgRegHistory
                     AuthoDate = sysDate
                     Authorised = Enums.EnumClass.AuthorisationEnum.Authorised
                     Supervisor = iSpr
-                    InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.UpdateMode)
+                    InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update)
 
                 ElseIf intPassReject = Enums.EnumClass.TransactionPassRejectEnum.Reject Then
                     ' Reject fetches the same YES-flagged rows and sets them back to NO,
@@ -357,7 +357,7 @@ Public Class bSecurityChgRegHistory
                     Supervisor = iSpr
                     ' Set before the save below for the same reason as blnPass.
                     blnReject = True
-                    InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.UpdateMode)
+                    InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update)
                 End If
             End If
 

@@ -244,10 +244,10 @@ Public Class bSecurityData : Inherits BusinessCommon
             ' The reload uses serial and field number 0, and it replaces rsMain, so the new
             ' row is added to whatever table the data layer returns. An update without a
             ' reload edits row 0 of the table from the last GetRecord.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.InsertMode Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 GetRecord(BranchCode, Acno, LimitNumber, 0, 0)
             End If
-            If UpdateMode = DataUpdateEnum.InsertMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)
             Else
@@ -256,7 +256,7 @@ Public Class bSecurityData : Inherits BusinessCommon
             ' RecordChanges must run before FillRs. It compares the values still held in row 0
             ' with the new property values, and after FillRs the row already holds the new
             ' values, so no change would be logged.
-            If UpdateMode = DataUpdateEnum.UpdateMode Then RecordChanges()
+            If UpdateMode = DataUpdateEnum.Update Then RecordChanges()
             FillRs()
             InsertUpdateRecord = objData.InsertUpdateRecord(rsMain)
             objData = Nothing

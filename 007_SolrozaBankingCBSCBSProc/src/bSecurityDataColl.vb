@@ -216,18 +216,18 @@ Public Class bSecurityDataColl
             ' In NewData mode every row gets the serial number fetched for the first row. All
             ' fields of one security share a serial and differ only by field number.
             For Index = 1 To mcolSecDataColl.Count
-                If UpdateMode = EnumClass.DataUpdateEnum.NewData Then
+                If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                     SecDataObj = mcolSecDataColl.Item(Index)
                     If Index = 1 Then
                         pSerialNumber = SecDataTable.GetNextSerialNumber(SecDataObj.Acno, SecDataObj.LimitNumber)
                         SecDataTable = Nothing
                     End If
                     SecDataObj.SerialNumber = pSerialNumber
-                    pUpdateMode = EnumClass.DataUpdateEnum.NewData
+                    pUpdateMode = EnumClass.DataUpdateEnum.Insert
                     SecDataObj.SecurityId = mcolSecDataColl.Item(Index).securityId
                     SecDataObj.SecurityType = mcolSecDataColl.Item(Index).SecurityType
                     Call SecDataObj.InsertUpdateRecord(pUpdateMode)
-                ElseIf UpdateMode = EnumClass.DataUpdateEnum.ModifyData Then
+                ElseIf UpdateMode = EnumClass.DataUpdateEnum.Update Then
                     ' Loads the stored row first, so the history written below holds the values as
                     ' they were before this edit.
                     If SecDataObj.GetRecord(mcolSecDataColl.Item(Index).BranchCode, mcolSecDataColl.Item(Index).Acno, mcolSecDataColl.Item(Index).LimitNumber, mcolSecDataColl.Item(Index).SerialNumber, mcolSecDataColl.Item(Index).FieldNumber) Then
@@ -247,9 +247,9 @@ Public Class bSecurityDataColl
                         ' One history row is kept per field key. It is updated if it exists and
                         ' inserted otherwise, and stamped with CorrId and CorrDate.
                         If (SecDataHistObj.GetRecord(SecDataObj.BranchCode, SecDataObj.Acno, SecDataObj.LimitNumber, SecDataObj.SerialNumber, SecDataObj.FieldNumber)) Then
-                            pHistUpdateMode = EnumClass.DataUpdateEnum.ModifyData
+                            pHistUpdateMode = EnumClass.DataUpdateEnum.Update
                         Else
-                            pHistUpdateMode = EnumClass.DataUpdateEnum.NewData
+                            pHistUpdateMode = EnumClass.DataUpdateEnum.Insert
                         End If
                         SecDataHistObj.BranchCode = SecDataObj.BranchCode
                         SecDataHistObj.Acno = SecDataObj.Acno
@@ -272,7 +272,7 @@ Public Class bSecurityDataColl
                     End If
 
                     ' first record for update security master detail is stroed in History table
-                    pUpdateMode = EnumClass.DataUpdateEnum.ModifyData
+                    pUpdateMode = EnumClass.DataUpdateEnum.Update
                     ' Only the three values come from the edited item. Every other column keeps
                     ' the stored value loaded above.
                     SecDataObj.ValueD = mcolSecDataColl.Item(Index).ValueD
@@ -299,12 +299,12 @@ Public Class bSecurityDataColl
                     SecDataObj.CorrOpr = CorrOpr
                     SecDataObj.CorrNode = CorrNode
                     Call SecDataObj.InsertUpdateRecord(pUpdateMode)
-                ElseIf UpdateMode = EnumClass.DataUpdateEnum.DeleteData Then
+                ElseIf UpdateMode = EnumClass.DataUpdateEnum.Delete Then
                     ' With bIsDelete False the rows are written as new rows and keep the serial
                     ' numbers they already carry. With bIsDelete True nothing is written in this
                     ' loop.
                     If (bIsDelete = False) Then
-                        pUpdateMode = EnumClass.DataUpdateEnum.NewData
+                        pUpdateMode = EnumClass.DataUpdateEnum.Insert
                         SecDataObj = mcolSecDataColl.Item(Index)
                         SecDataObj.SecurityId = mcolSecDataColl.Item(Index).securityId
                         SecDataObj.SecurityType = mcolSecDataColl.Item(Index).SecurityType
@@ -409,9 +409,9 @@ Public Class bSecurityDataColl
                     .OldPolicyNo = aRecord(15)
                     .InsPremiumAmount = aRecord(16)
                     If bIsUpdate Then
-                        .InsertUpdateRecord(EnumClass.DataUpdateEnum.ModifyData)
+                        .InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                     Else
-                        .InsertUpdateRecord(EnumClass.DataUpdateEnum.NewData)
+                        .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
 
                         ' When a new policy replaces an older serial, the older policy is marked
                         ' status 9. GetRecord reloads the same object with the old row before it
@@ -419,7 +419,7 @@ Public Class bSecurityDataColl
                         If (.OldSrNo > 0) Then
                             If bInsuranceDetails.GetRecord(Val(aRecord(1)), Val(aRecord(2)), Val(aRecord(3)), .OldSrNo) Then
                                 bInsuranceDetails.Status = 9
-                                .InsertUpdateRecord(EnumClass.DataUpdateEnum.ModifyData)
+                                .InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                             End If
                         End If
                     End If
@@ -462,9 +462,9 @@ Public Class bSecurityDataColl
                     .Operator_Renamed = Val(aRecord(12))
                     .Status = Val(aRecord(13))
                     If bIsUpdate Then
-                        .InsertUpdateRecord(EnumClass.DataUpdateEnum.ModifyData)
+                        .InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                     Else
-                        .InsertUpdateRecord(EnumClass.DataUpdateEnum.NewData)
+                        .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                     End If
                 End With
             Next
@@ -487,7 +487,7 @@ Public Class bSecurityDataColl
                 If (bSecurityMaster.UsedAmount < 0) Then
                     bSecurityMaster.UsedAmount = 0
                 End If
-                bSecurityMaster.InsertUpdateRecord(EnumClass.DataUpdateEnum.ModifyData)
+                bSecurityMaster.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
             End If
             Exit Function
         Catch errObj As Exception

@@ -1056,7 +1056,7 @@ Public Class bSecurityDetails
             ' finds a row, GetRecord also reloads the properties from it before FillRs runs. The
             ' dummy and non-dummy branches make the same calls and differ only in the IsDummy
             ' value passed on.
-            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.AddMode Then
+            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 If IsDummy Then
                     If IsNothing(blnCstSecurityLine) Then
                         GetRecord(Acno, LimitNo, SerialNo, IsDummy)

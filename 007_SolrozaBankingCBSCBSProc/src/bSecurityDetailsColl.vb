@@ -139,9 +139,9 @@ Public Class bSecurityDetailsColl
                             End If
                         End If
                         If IsNothing(blnByCustNo) Then
-                            Add(DataUpdateEnum.ModeAdd, True)
+                            Add(DataUpdateEnum.Insert, True)
                         Else
-                            Add(DataUpdateEnum.ModeAdd, True, blnByCustNo, IsNewCustSecDtl)
+                            Add(DataUpdateEnum.Insert, True, blnByCustNo, IsNewCustSecDtl)
                         End If
                     End If
                 End If

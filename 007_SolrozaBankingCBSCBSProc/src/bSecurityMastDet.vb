@@ -175,10 +175,10 @@ Public Class bSecurityMastDet
             ' Add mode always queries again by the current key properties to get a table to append
             ' to. Modify mode reuses the table from an earlier GetRecord and needs it to hold a
             ' row, or Rows(0) raises an error.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.ModeAdd Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 GetRecord(SecurityId, SecurityBaseCode, FieldNumber, SerialNumber)
             End If
-            If UpdateMode = DataUpdateEnum.ModeAdd Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 dr = rsMain.NewRow()
                 rsMain.Rows.Add(dr)
             Else

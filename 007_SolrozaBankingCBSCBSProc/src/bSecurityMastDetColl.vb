@@ -233,7 +233,7 @@ Public Class bSecurityMastDetColl
             SecDataDetObj = New bSecurityMastDet
             SecDataObj = New dSecurityMastDet
             For CTR = 1 To mcolSecDataColl.Count()
-                If UpdateMode = EnumClass.DataUpdateEnum.dDATAADD Then
+                If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                     SecDataDetObj = mcolSecDataColl(CTR)
                     ' In add mode one new serial number is fetched for the first item and given to
                     ' every item, so all fields saved in one call share a serial number. The data
@@ -245,8 +245,8 @@ Public Class bSecurityMastDetColl
                     ' SecDataDetObj refers to the stored item here, so the item in the collection
                     ' itself gets the new serial number.
                     SecDataDetObj.SerialNumber = SerialNum
-                    Mode = EnumClass.DataUpdateEnum.dDATAADD
-                ElseIf UpdateMode = EnumClass.DataUpdateEnum.dDATAMODIFY Then ' if serial number is not null, It checks if the record already exists. If the record exists it fires a call to update the same
+                    Mode = EnumClass.DataUpdateEnum.Insert
+                ElseIf UpdateMode = EnumClass.DataUpdateEnum.Update Then ' if serial number is not null, It checks if the record already exists. If the record exists it fires a call to update the same
                     ' Loads the stored row for the item's key (id, base code, field number, serial
                     ' number) into SecDataDetObj, which then holds the values from before the
                     ' change.
@@ -266,7 +266,7 @@ Public Class bSecurityMastDetColl
                             SecDataHist.ValueV = SecDataDetObj.ValueV
                             SecDataHist.ValueN = SecDataDetObj.ValueN
                             SecDataHist.ValueD = SecDataDetObj.ValueD
-                            Call SecDataHist.InsertUpdateRecord(EnumClass.DataUpdateEnum.dDATAMODIFY)
+                            Call SecDataHist.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                         Else
                             SecDataHist.SecurityId = SecDataDetObj.SecurityId
                             SecDataHist.SecurityBaseCode = SecDataDetObj.SecurityBaseCode
@@ -276,11 +276,11 @@ Public Class bSecurityMastDetColl
                             SecDataHist.ValueV = SecDataDetObj.ValueV
                             SecDataHist.ValueN = SecDataDetObj.ValueN
                             SecDataHist.ValueD = SecDataDetObj.ValueD
-                            Call SecDataHist.InsertUpdateRecord(EnumClass.DataUpdateEnum.dDATAADD)
+                            Call SecDataHist.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                         End If
                         SecDataHist = Nothing
                         'The record exists, so set update mode
-                        Mode = EnumClass.DataUpdateEnum.dDATAMODIFY
+                        Mode = EnumClass.DataUpdateEnum.Update
                         ' The new values are copied in only after the history row has been
                         ' written, so history keeps the old values. Only ValueD, ValueN and ValueV
                         ' come from the collection; Caption and Status stay as stored.
@@ -289,7 +289,7 @@ Public Class bSecurityMastDetColl
                         SecDataDetObj.ValueV = (mcolSecDataColl(CTR).ValueV)
                     Else
                         'Record does not exist, so set Add mode only
-                        Mode = EnumClass.DataUpdateEnum.dDATAADD
+                        Mode = EnumClass.DataUpdateEnum.Insert
                         ' With no stored row, the collection item itself is added with its own
                         ' serial number.
                         SecDataDetObj = mcolSecDataColl(CTR)
@@ -401,9 +401,9 @@ Public Class bSecurityMastDetColl
                     .OldSrNo = CShort(Val(UpdateStr(14)))
                     .OldPolicyNo = UpdateStr(15)
                     If FlagRecExist Then
-                        .InsertUpdateRecord(EnumClass.DataUpdateEnum.dDATAMODIFY)
+                        .InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                     Else
-                        .InsertUpdateRecord(EnumClass.DataUpdateEnum.dDATAADD)
+                        .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                     End If
 
                 End With
@@ -458,9 +458,9 @@ Public Class bSecurityMastDetColl
                     .Weight = UpdateStr(3)
 
                     If FlagRecExist Then
-                        .InsertUpdateRecord(EnumClass.DataUpdateEnum.dDATAMODIFY)
+                        .InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                     Else
-                        .InsertUpdateRecord(EnumClass.DataUpdateEnum.dDATAADD)
+                        .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                     End If
 
 

@@ -150,10 +150,10 @@ Partial Public Class bSecurityMastDetHistory
             ' Add mode always reloads by the current key properties so the new row is appended to
             ' a table that has the right columns. In update mode the table loaded earlier is
             ' reused.
-            If rsMain Is Nothing = True Or UpdateMode = DataUpdateEnum.Add Then
+            If rsMain Is Nothing = True Or UpdateMode = DataUpdateEnum.Insert Then
                 GetRecord(SecurityId, SecurityBaseCode, FieldNumber, SerialNumber)
             End If
-            If UpdateMode = DataUpdateEnum.Add Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)
             Else

@@ -263,9 +263,9 @@ Public Class bSecurityTrans : Inherits BusinessCommon
 
             objSecurityMaster = New dSecurityMaster()
 
-            If UpdateMode = DataUpdateEnum.InsertData And rsMain Is Nothing Then rsMain = New DataTable()
+            If UpdateMode = DataUpdateEnum.Insert And rsMain Is Nothing Then rsMain = New DataTable()
 
-            If UpdateMode = DataUpdateEnum.InsertData Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' Reloads rsMain so the new row gets the table's column layout. If this returns a
                 ' row, FillProperties replaces the caller's property values.
                 GetRecord(0, 0)

@@ -281,7 +281,7 @@ Public Class bSecurityValueUpdation
             ' found, rsMain has no row and FillRs fails on Rows(0).
             If rsMain Is Nothing Then GetRecord(BranchCode, Acno, LimitNo)
 
-            If UpdateMode = DataUpdateEnum.InsertMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' Reloads rsMain with zero keys so the new row gets its columns, replacing any
                 ' earlier load. Zero keys must match no stored row. Otherwise FillProperties would
                 ' overwrite the caller's values, and FillRs would write into Rows(0) instead of
@@ -342,7 +342,7 @@ Public Class bSecurityValueUpdation
                     AuthorisedDate = Now
                     Authorised = 1
                     Supervisor = pSpr
-                    If InsertUpdateRecord(DataUpdateEnum.UpdateMode) Then
+                    If InsertUpdateRecord(DataUpdateEnum.Update) Then
                         Dim objLimit As New bLimitAccount
                         ' If no limit is found, only the limit recalculation is skipped. The
                         ' security value is still updated and PassReject returns True.
@@ -360,7 +360,7 @@ Public Class bSecurityValueUpdation
                             ' means no cap.
                             If mLimitAmount > objLimit.Amount And objLimit.Amount <> 0 Then mLimitAmount = objLimit.Amount
                             objLimit.DrawingPower = mLimitAmount
-                            objLimit.InsertUpdateRecord(DataUpdateEnum.UpdateMode)
+                            objLimit.InsertUpdateRecord(DataUpdateEnum.Update)
                         End If
                         rsData = New CBSData.dSecurityData
                         rsData.UpdateSecurityValue(mvarNewValue, pAcNo, pLimitNo, mSecCode)
@@ -372,7 +372,7 @@ Public Class bSecurityValueUpdation
                     ' Rejection only sets Status to 9. Authorised, the limit and the stored
                     ' security value are left unchanged.
                     Status = 9
-                    If InsertUpdateRecord(DataUpdateEnum.UpdateMode) Then
+                    If InsertUpdateRecord(DataUpdateEnum.Update) Then
                         PassReject = True
                     Else
                         strError = "Error While Passing The Record" & "|"
@@ -411,7 +411,7 @@ Public Class bSecurityValueUpdation
             ' SecurityType is passed as text to an Integer parameter, so it must hold a number.
             If rsMain Is Nothing Then GetValuationRecord(BranchCode, Acno, SecurityType)
 
-            If UpdateMode = DataUpdateEnum.InsertMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' Same rule as in InsertUpdateRecord. Zero keys must return no rows, or the
                 ' caller's values are overwritten and FillRs misses the added row.
                 GetValuationRecord(0, 0, 0)

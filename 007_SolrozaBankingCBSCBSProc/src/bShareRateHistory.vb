@@ -175,7 +175,7 @@ Public Class bShareRateHistory : Inherits BusinessCommon
 			Dim objShareRateHistory As New dShareRateHistory
 			' A new row is built on the table returned for key 0, which supplies the columns. An
 			' update with nothing loaded also takes this path.
-			If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.InsertMode Then
+			If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
 				lgCheck = GetRecord(0)
 				dr = rsMain.NewRow()
 				rsMain.Rows.Add(dr)
@@ -229,7 +229,7 @@ Public Class bShareRateHistory : Inherits BusinessCommon
 						If objRateHistory.GetRecord(Val(arrData(0))) Then
 							objRateHistory.EffectiveDate = vrEffDate
 							objRateHistory.Price = Val(arrData(2))
-							objRateHistory.InsertUpdateRecord(UpdateMode:=DataUpdateEnum.UpdateMode)
+							objRateHistory.InsertUpdateRecord(UpdateMode:=DataUpdateEnum.Update)
 						End If
 					Else
 						If Val(arrData(0)) = 0 Then
@@ -237,7 +237,7 @@ Public Class bShareRateHistory : Inherits BusinessCommon
 							objRateHistory.ScriptCode = strScriptCode
 							objRateHistory.Operator_Renamed = lgOpr
 							objRateHistory.Price = Val(arrData(2))
-							objRateHistory.InsertUpdateRecord(UpdateMode:=DataUpdateEnum.InsertMode)
+							objRateHistory.InsertUpdateRecord(UpdateMode:=DataUpdateEnum.Insert)
 						End If
 					End If
 					' The script master's last price and date are updated for every entry, even
@@ -245,7 +245,7 @@ Public Class bShareRateHistory : Inherits BusinessCommon
 					If objScriptMaster.GetRecordByScriptCode(strScriptCode) Then
 						objScriptMaster.LastPrice = Val(arrData(2))
 						objScriptMaster.LastPriceDate = vrEffDate
-						objScriptMaster.InsertUpdateRecord(UpdateMode:=DataUpdateEnum.UpdateMode)
+						objScriptMaster.InsertUpdateRecord(UpdateMode:=DataUpdateEnum.Update)
 					End If
 				Next
 			End If

@@ -537,10 +537,10 @@ Public Class bShareScriptMaster
             ' GetRecord(0) must return no row here. If it found one, FillProperties would run and
             ' overwrite the values the caller set on the properties before FillRs copies them into
             ' the row.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.NewRecord Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 GetRecord(0)
             End If
-            If UpdateMode = DataUpdateEnum.NewRecord Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' The new row is added to the table returned by GetRecord(0), so it gets that
                 ' table's columns.
                 dr = rsMain.NewRow()
@@ -553,7 +553,7 @@ Public Class bShareScriptMaster
 
             ' History is written only for updates whose Authorised property is 0. New records and
             ' updates with Authorised set are saved without change entries.
-            If UpdateMode = DataUpdateEnum.UpdateRecord Then
+            If UpdateMode = DataUpdateEnum.Update Then
                 If Authorised = 0 Then
                     ' This must run before FillRs. It compares the row's stored values with the
                     ' properties, and once FillRs has copied the properties in, no field would
@@ -696,7 +696,7 @@ Public Class bShareScriptMaster
                 RecordChanges = False
                 ' InsertUpdateRecord calls this only for UpdateRecord. NewRecord returns True
                 ' without logging anything.
-                If UpdateMode = DataUpdateEnum.NewRecord Then
+                If UpdateMode = DataUpdateEnum.Insert Then
                     RecordChanges = True
                     Exit Function
                 End If

@@ -186,11 +186,11 @@ Public Class bSignatories
             ' Add mode always reloads, so the table it gets has the schema that NewRow needs.
             ' Any other mode reuses the table from the last GetRecord and writes to its first
             ' row.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Add Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 Call GetRecord(Me.mvarBranchCode, 0)
             End If
 
-            If UpdateMode = DataUpdateEnum.Add Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)
             Else

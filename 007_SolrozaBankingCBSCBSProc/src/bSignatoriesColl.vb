@@ -350,7 +350,7 @@ Public Class bSignatoriesColl
                         objSig.EffectiveDate = .Item(intSigI).EffectiveDate
                         objSig.Status = .Item(intSigI).Status
                         objSig.CustNo = .Item(intSigI).CustNo
-                        objSig.InsertUpdateRecord(EnumClass.DataUpdateEnum.Add)
+                        objSig.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
 
                         If RecordChanges Then
                             ' A new row is recorded as a single entry holding the name and limit,

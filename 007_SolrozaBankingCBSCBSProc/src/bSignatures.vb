@@ -2,7 +2,7 @@ Imports Solroza.Banking.CBS.CBSData
 imports Solroza.Banking.CBS.Enums.EnumClass
 imports CrystalDecisions.CrystalReports.Engine
 imports CommonReportLib
-imports Solroza.Banking.CBS.CBSEnums
+imports Solroza.Banking.CBS.Enums
 Imports Solroza.Banking.CBS.Parameters
 ''' <summary>
 ''' Holds one signature/photo record, for an account signatory, an employee code or a user, plus
@@ -383,7 +383,7 @@ Public Class bSignatures
 		Dim db As dSignatures
 		Try
 			db = New dSignatures
-			If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.dAdd Then
+			If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
 				rsMain = New DataTable
 				' The lookup for Auto 0 replaces rsMain and supplies the column layout for the
 				' new row. If a record with Auto 0 existed, FillProperties would load it over
@@ -405,7 +405,7 @@ Public Class bSignatures
 			End If
 			' On an add, EntryTime is always the save moment, whatever the property or FillRs
 			' set.
-			If UpdateMode = DataUpdateEnum.dAdd Then
+			If UpdateMode = DataUpdateEnum.Insert Then
 				rsMain.Rows(CInt(0)).Item("NodeID") = NodeID
 				rsMain.Rows(CInt(0)).Item("EntryTime") = Now
 			End If
@@ -605,7 +605,7 @@ Public Class bSignatures
 				If rsOldPhoto.Rows(0).IsNull("PrevAuto") = False Then
 					pPrevAuto = CInt(rsOldPhoto.Rows(0).Item("PrevAuto"))
 				End If
-				If intPassReject = TransactionPassRejectEnum.PassTrn Then
+				If intPassReject = TransactionPassRejectEnum.Pass Then
 
 					' The operator check applies only to passing, not to rejecting. This exit
 					' leaves the return value False, and strError holds the reason.
@@ -666,7 +666,7 @@ Public Class bSignatures
 					Else
 						strError = "Error While Passing The Record|"
 					End If
-				ElseIf intPassReject = TransactionPassRejectEnum.RejectTrn Then
+				ElseIf intPassReject = TransactionPassRejectEnum.Reject Then
 
 					drSign = rsOldPhoto.Rows(0)
 					' A rejected entry is marked 9 (eDelete_Update) but still gets Authorised
@@ -756,7 +756,7 @@ Public Class bSignatures
 				If rsOldPhoto.Rows(0).IsNull("PrevAuto") = False Then
 					pPrevAuto = CInt(rsOldPhoto.Rows(0).Item("PrevAuto"))
 				End If
-				If intPassReject = TransactionPassRejectEnum.PassTrn Then
+				If intPassReject = TransactionPassRejectEnum.Pass Then
 
 					If pOpr = pSpr Then
 						strError = "Entry Operator and Authoriser can not be same|"
@@ -805,7 +805,7 @@ Public Class bSignatures
 					Else
 						strError = "Error While Passing The Record|"
 					End If
-				ElseIf intPassReject = TransactionPassRejectEnum.RejectTrn Then
+				ElseIf intPassReject = TransactionPassRejectEnum.Reject Then
 
 					drSign = rsOldPhoto.Rows(0)
 					drSign.Item("Status") = 9
@@ -888,7 +888,7 @@ Public Class bSignatures
 				If rsOldPhoto.Rows(0).IsNull("PrevAuto") = False Then
 					pPrevAuto = CInt(rsOldPhoto.Rows(0).Item("PrevAuto"))
 				End If
-				If intPassReject = TransactionPassRejectEnum.PassTrn Then
+				If intPassReject = TransactionPassRejectEnum.Pass Then
 
 					If pOpr = pSpr Then
 						strError = "Entry Operator and Authoriser can not be same|"
@@ -936,7 +936,7 @@ Public Class bSignatures
 					Else
 						strError = "Error While Passing The Record|"
 					End If
-				ElseIf intPassReject = TransactionPassRejectEnum.RejectTrn Then
+				ElseIf intPassReject = TransactionPassRejectEnum.Reject Then
 
 					drSign = rsOldPhoto.Rows(0)
 					drSign.Item("Status") = 9

@@ -585,7 +585,7 @@ Partial Public Class bSignaturesColl
                                 .AuthorisedDateTime = Nothing
                                 .AuthoNode = 0
 
-                                .InsertUpdateRecord(EnumClass.DataUpdateEnum.eDataAdd)
+                                .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
 
                                 If iType = eSignType.eCustomer Then
 
@@ -679,7 +679,7 @@ Partial Public Class bSignaturesColl
                             objSignatures.AuthorisedDateTime = Nothing
                             objSignatures.AuthoNode = 0
 
-                            objSignatures.InsertUpdateRecord(EnumClass.DataUpdateEnum.eDataAdd)
+                            objSignatures.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
 
                             If iType = eSignType.eCustomer Then
 

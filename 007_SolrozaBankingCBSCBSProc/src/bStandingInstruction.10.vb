@@ -382,7 +382,7 @@ Partial Public Class bStandingInstruction
                             bDailyTrans.LedgerNumber = rowSI("drLedger")
                             bDailyTrans.CrDr = TransactionNatureEnum.tnfCredit
                             bDailyTrans.Particulars = "SI No : " & rowSI("Code") & " " & rowSI("DebitParticulars")
-                            bDailyTrans.InsertUpdateRecord(DataUpdateEnum.DataInsert)
+                            bDailyTrans.InsertUpdateRecord(DataUpdateEnum.Insert)
 
                             ' A substitution deposit also needs its deposit ledger updated.
                             ' Overdue deposits go through their own save routine.
@@ -484,7 +484,7 @@ Partial Public Class bStandingInstruction
                                                 , bDailyTrans.Amount, WorkingDate, bDailyTrans.Accounts.AccountType.ODIntOnDeposit)
                                             bDailyTrans.Authorised = Authorisation.Pending
                                             bDailyTrans.TrnProcessType = TransProcessEnum.tpfForRepayment
-                                            bDailyTrans.InsertUpdateRecord(DataUpdateEnum.DataInsert)
+                                            bDailyTrans.InsertUpdateRecord(DataUpdateEnum.Insert)
 
                                             If uDailyTrans Is Nothing = True Then uDailyTrans = New uDailyTransactions
                                             With uDailyTrans
@@ -510,7 +510,7 @@ Partial Public Class bStandingInstruction
                                             End If
                                             uDailyTrans.PassTrn(bDailyTrans.BranchCode, bDailyTrans.TrnAuto, Authorisation.Allow, False) 'pass all of charges in this connection
                                         Else
-                                            bDailyTrans.InsertUpdateRecord(DataUpdateEnum.DataInsert)
+                                            bDailyTrans.InsertUpdateRecord(DataUpdateEnum.Insert)
                                         End If
 
 
@@ -534,7 +534,7 @@ Partial Public Class bStandingInstruction
                                                     bDeposit.PaidInstallment = CType(bDeposit.PaidInstallment + Int(netAmt / bDeposit.InstallmentAmount), Short)
                                                 End If
                                                 bDeposit.InstallmentPaidDate = bDailyTrans.TrnDate
-                                                bDeposit.InsertUpdateRecord(DataUpdateEnum.DataUpdate)
+                                                bDeposit.InsertUpdateRecord(DataUpdateEnum.Update)
                                             End If
                                             bDeposit = Nothing
                                         End If
@@ -568,7 +568,7 @@ Partial Public Class bStandingInstruction
                                                 .CurrencyCode = bDailyTrans.Accounts.CurrencyCode
                                                 .Particulars = bDailyTrans.Particulars
                                             End With
-                                            bDailyTrans.InsertUpdateRecord(DataUpdateEnum.DataInsert)
+                                            bDailyTrans.InsertUpdateRecord(DataUpdateEnum.Insert)
                                         End If
                                     End If
 
@@ -626,7 +626,7 @@ Partial Public Class bStandingInstruction
                                                 bDailyTrans.LedgerNumber = bDailyTrans.Accounts.Ledger
                                                 bDailyTrans.AcType = CType(Me(bRemPara.CommissionPLAC), Short)
                                                 bDailyTrans.ServiceTaxVoucherInfo = bDailyTrans.RemitDetails.CalcServiceTaxVoucherInfo
-                                                bDailyTrans.InsertUpdateRecord(DataUpdateEnum.DataInsert)
+                                                bDailyTrans.InsertUpdateRecord(DataUpdateEnum.Insert)
                                                 AddRecToIncomeLekage(1, bDailyTrans.BranchCode, bDailyTrans.TrnDate, bDailyTrans.TrnAuto, rowSI("DebitAcno"), bDailyTrans.AcNo, bDailyTrans.CrDr, bDailyTrans.Particulars, ChargesEnum.CHSTNINTRADDART23M, rowSI("DDCommPattern").ToString, rowSI("DDCommSubPattern").ToString, IIf(IsDBNull(rowSI("SysCalcCommission")) = True, 0, rowSI("SysCalcCommission")), bDailyTrans.Amount, Amount, 0)
                                                 bDailyTrans.ServiceTaxVoucherInfo = ""
 
@@ -642,7 +642,7 @@ Partial Public Class bStandingInstruction
                                                 bDailyTrans.BranchCode = rowSI("BranchCode")
                                                 bDailyTrans.LedgerNumber = bDailyTrans.Accounts.Ledger
                                                 bDailyTrans.AcType = CType(Me(bRemPara.ExchangePLAC), Short)
-                                                bDailyTrans.InsertUpdateRecord(DataUpdateEnum.DataInsert)
+                                                bDailyTrans.InsertUpdateRecord(DataUpdateEnum.Insert)
                                                 AddRecToIncomeLekage(2, bDailyTrans.BranchCode, bDailyTrans.TrnDate, bDailyTrans.TrnAuto, rowSI("DebitAcno"), bDailyTrans.AcNo, bDailyTrans.CrDr, bDailyTrans.Particulars, ChargesEnum.CHSTNEXHTRADDEXHTRANSACT, rowSI("DDExchPattern").ToString, rowSI("DDExchSubPattern").ToString, IIf(IsDBNull(rowSI("SysCalcExchange")) = True, 0, rowSI("SysCalcExchange")), bDailyTrans.Amount, Amount, 0)
                                             Else
                                                 bDailyTrans.RemitDetails.Exchange = 0
@@ -668,7 +668,7 @@ Partial Public Class bStandingInstruction
                                         ElseIf rowSI("CreditTO") = 6 Then
                                             bDailyTrans.VoucherType = 10
                                         End If
-                                        bDailyTrans.InsertUpdateRecord(DataUpdateEnum.DataInsert)
+                                        bDailyTrans.InsertUpdateRecord(DataUpdateEnum.Insert)
                                     End If
 
                                 Case Else
@@ -707,7 +707,7 @@ Partial Public Class bStandingInstruction
                                     Else
                                         bDailyTrans.VoucherType = VoucherTypesEnum.vtfContra
                                     End If
-                                    bDailyTrans.InsertUpdateRecord(DataUpdateEnum.DataInsert)
+                                    bDailyTrans.InsertUpdateRecord(DataUpdateEnum.Insert)
                                     If BaseType = BaseTypeEnum.bstDeposit AndAlso strDebitDepositNature = "D" Then
                                         bDailyTrans.Accounts.DepositMaster.GetRecord(rowSI("DebitAcno"), tempDepositNumber, 0, Nothing, 0, 0)
                                         bDailyTrans.SaveDepositTransaction(0, False, 0)
@@ -736,7 +736,7 @@ Partial Public Class bStandingInstruction
                                     bDailyTrans.TrnProcessType = TransProcessEnum.tpfSI
                                     bDailyTrans.VoucherType = VoucherTypesEnum.vtfContra
                                     bDailyTrans.ServiceTaxVoucherInfo = rowSI("STSIChargesVoucherInfo") & ""
-                                    bDailyTrans.InsertUpdateRecord(DataUpdateEnum.DataInsert)
+                                    bDailyTrans.InsertUpdateRecord(DataUpdateEnum.Insert)
                                     AddRecToIncomeLekage(1, bDailyTrans.BranchCode, bDailyTrans.TrnDate, bDailyTrans.TrnAuto, rowSI("DebitAcno"), bDailyTrans.AcNo, bDailyTrans.CrDr, bDailyTrans.Particulars, ChargesEnum.CHSTNSICHG, rowSI("SIChargesCode").ToString, rowSI("SICHGSubPatt").ToString, IIf(IsDBNull(rowSI("SysCalcSICharges")) = True, 0, rowSI("SysCalcSICharges")), bDailyTrans.Amount, Amount, 0)
                                     bDailyTrans.ServiceTaxVoucherInfo = ""
                                     'Changed service Tax is added for SI Charges(31/05/2005)
@@ -807,7 +807,7 @@ GoForNextBlock:
                             bDailyTrans.Particulars = "SI No.: " & rowSI("Code") & " SI Unexecution Charges"
 
                             bDailyTrans.VoucherType = VoucherTypesEnum.vtfContra
-                            bDailyTrans.InsertUpdateRecord(DataUpdateEnum.DataInsert)
+                            bDailyTrans.InsertUpdateRecord(DataUpdateEnum.Insert)
 
                             bDailyTrans.Amount = rowSI("UnExecutionChg")
                             bDailyTrans.AcNo = plAcNoForSICharges
@@ -820,7 +820,7 @@ GoForNextBlock:
                             bDailyTrans.VoucherType = VoucherTypesEnum.vtfContra
                             bDailyTrans.ServiceTaxVoucherInfo = rowSI("STUnExecChgVoucherInfo") & ""
 
-                            bDailyTrans.InsertUpdateRecord(DataUpdateEnum.DataInsert)
+                            bDailyTrans.InsertUpdateRecord(DataUpdateEnum.Insert)
                             bDailyTrans.ServiceTaxVoucherInfo = ""
 
                         End If

@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 
 Imports System.Transactions
-Imports Solroza.Banking.CBS.CBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports Solroza.Banking.CBS.Utils.STL.Logging
 Imports Solroza.Banking.CBS.Utils.STL.FuncComm
 Imports Solroza.Banking.CBS.DBData.dbConData

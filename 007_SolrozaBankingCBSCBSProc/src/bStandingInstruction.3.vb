@@ -234,17 +234,17 @@ Partial Public Class bStandingInstruction
 
             ' A new record, or one saved without loading first, is loaded by Code here. It then
             ' gets the branch working date as SIdate and starts unauthorised.
-            If Me.rsMain Is Nothing Or UpdateMode = DataUpdateEnum.AddMode Then
+            If Me.rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 GetRecord(Me.Code)
                 Me.SIdate = trandate
                 Me.Authorised = AuthorisedEnum.UnAuthorised
 
             End If
 
-            If UpdateMode = DataUpdateEnum.AddMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 dr = rsMain.NewRow
                 Me.rsMain.Rows.Add(dr)
-            ElseIf UpdateMode = DataUpdateEnum.EditMode Then
+            ElseIf UpdateMode = DataUpdateEnum.Update Then
                 dr = rsMain.Rows(0)
                 ' Only a plain edit is logged and marked Edit. While blnPass or blnReject is set,
                 ' the authorised status is kept as it is.
@@ -257,7 +257,7 @@ Partial Public Class bStandingInstruction
 
             ' Priority is fixed only when the record is added, so an edit keeps the instruction's
             ' place in the queue.
-            If UpdateMode = DataUpdateEnum.AddMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 '* Fetching max of SIPriority 
                 Dim objSiDb As New dStandingInstruction
                 ' The priority depends on the next maturity date, the debit account and the branch
@@ -303,17 +303,17 @@ Partial Public Class bStandingInstruction
 
             trandate = FetchWorkingDate(Me.BranchCode)
 
-            If Me.rsMain Is Nothing Or UpdateMode = DataUpdateEnum.AddMode Then
+            If Me.rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 GetRecord(Me.Code)
                 Me.SIdate = trandate
                 Me.Authorised = AuthorisedEnum.UnAuthorised
 
             End If
 
-            If UpdateMode = DataUpdateEnum.AddMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 dr = rsMain.NewRow
                 Me.rsMain.Rows.Add(dr)
-            ElseIf UpdateMode = DataUpdateEnum.EditMode Then
+            ElseIf UpdateMode = DataUpdateEnum.Update Then
                 dr = rsMain.Rows(0)
                 If Not Me.blnPass And Not Me.blnReject Then
                     ' A plain edit here sets Authorised to 3, not to AuthorisedEnum.Edit.

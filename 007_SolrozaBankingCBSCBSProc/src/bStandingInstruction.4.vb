@@ -607,7 +607,7 @@ Partial Public Class bStandingInstruction : Inherits BusinessCommon
                 ' blnPass is True only during this save and is lowered straight after it.
                 blnPass = True
 
-                If InsertUpdateRecord(DataUpdateEnum.eModify) Then
+                If InsertUpdateRecord(DataUpdateEnum.Update) Then
                     bResult = True
                 End If
             End If

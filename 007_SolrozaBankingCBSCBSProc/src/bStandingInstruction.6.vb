@@ -396,7 +396,7 @@ Partial Public Class bStandingInstruction
                                 objDailyTransactions.CrDr = EnumClass.TransactionNatureEnum.SIDebit
                                 objDailyTransactions.Particulars = "SI No : " & oRow("Code") & " " & oRow("DebitParticulars")
                                 objDailyTransactions.CurrencyCode = objDailyTransactions.Accounts.CurrencyCode
-                                objDailyTransactions.InsertUpdateRecord(EnumClass.DataUpdateEnum.Add)
+                                objDailyTransactions.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                 If drbase = EnumClass.BaseTypeEnum.Borrowings And objDailyTransactions.Accounts.AccountType.SchemeNature = "D" Then
                                     ' The deposit master is re-read after the insert to decide
                                     ' between the overdue and the normal deposit save.
@@ -452,7 +452,7 @@ Partial Public Class bStandingInstruction
                                                     objDailyTransactions.RemitDetails.AuthoriseSign2 = UserId
                                                     objDailyTransactions.RemitDetails.BCRemarks = "S.I. " & oRow("Code") & " " & oRow("Remarks")
                                                     objDailyTransactions.RemitDetails.BranchCode = objDailyTransactions.BranchCode
-                                                    objDailyTransactions.RemitDetails.CrossMarking = EnumClass.EnumYesNo.Yes
+                                                    objDailyTransactions.RemitDetails.CrossMarking = EnumClass.YesNoEnum.Yes
                                                     ' With no remitting branch on the SI, the SI's own
                                                     ' branch is used.
                                                     objDailyTransactions.RemitDetails.RemBranchCode = IIf(IsDBNull(oRow("RemBranchCode")), oRow("BranchCode"), oRow("RemBranchCode"))
@@ -468,7 +468,7 @@ Partial Public Class bStandingInstruction
                                                     objDailyTransactions.PayOrderDetails.AuthoSign2 = UserId
                                                     objDailyTransactions.PayOrderDetails.BranchCode = objDailyTransactions.BranchCode
                                                     objDailyTransactions.PayOrderDetails.CrDr = objDailyTransactions.CrDr
-                                                    objDailyTransactions.PayOrderDetails.CrossingMarking = EnumClass.EnumYesNo.Yes
+                                                    objDailyTransactions.PayOrderDetails.CrossingMarking = EnumClass.YesNoEnum.Yes
                                                     objDailyTransactions.PayOrderDetails.Favouring = oRow("Favouring")
                                                     objDailyTransactions.PayOrderDetails.Operator_Renamed = UserId
                                                     objDailyTransactions.PayOrderDetails.PrintedStatus = 0
@@ -498,7 +498,7 @@ Partial Public Class bStandingInstruction
                                                 ' FillLoanInfoCommon has run.
                                                 objDailyTransactions.Authorised = EnumAuthorised.PendingAuthorisation
                                                 objDailyTransactions.TrnProcessType = EnumClass.TransProcessEnum.Others
-                                                objDailyTransactions.InsertUpdateRecord(EnumClass.DataUpdateEnum.Add)
+                                                objDailyTransactions.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                                 If objTrn Is Nothing Then objTrn = New uDailyTransactions
                                                 With objTrn
                                                     .Supervisor = objDailyTransactions.Supervisor
@@ -511,7 +511,7 @@ Partial Public Class bStandingInstruction
                                                     .LoanRecPenal = vsPenal3
                                                     .LoanRecPrinciple = vsPrincipal3
                                                 End With
-                                                If objDailyTransactions.Accounts.AccountType.ODIntOnDeposit = EnumClass.EnumYesNo.Yes Then
+                                                If objDailyTransactions.Accounts.AccountType.ODIntOnDeposit = EnumClass.YesNoEnum.Yes Then
                                                     objTrn.LoanRepayWithBreakup = True
                                                 Else
                                                     objTrn.LoanRepayWithBreakup = False
@@ -524,7 +524,7 @@ Partial Public Class bStandingInstruction
                                                 objTrn.LoanBreakUpDetails = objDailyTransactions.TrnAuto & "^" & objDailyTransactions.AcNo & "^" & vsCharges3 & "^" & vsPenal3 & "^" & vsInterest3 & "^" & vsPrincipal3 & "|"
                                                 objTrn.PassTrn(objDailyTransactions.BranchCode, objDailyTransactions.TrnAuto, EnumClass.AuthoIDEnum.AllPass, False)
                                             Else
-                                                objDailyTransactions.InsertUpdateRecord(EnumClass.DataUpdateEnum.Add)
+                                                objDailyTransactions.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                             End If
                                             ' Recurring-deposit recoveries skip the deposit
                                             ' transaction save. Every other deposit credit makes
@@ -579,7 +579,7 @@ Partial Public Class bStandingInstruction
                                                 .CurrencyCode = objDailyTransactions.Accounts.CurrencyCode
                                                 .Particulars = objDailyTransactions.Particulars
                                             End With
-                                            objDailyTransactions.InsertUpdateRecord(EnumClass.DataUpdateEnum.Add)
+                                            objDailyTransactions.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
 
                                         End If
                                     End If
@@ -603,7 +603,7 @@ Partial Public Class bStandingInstruction
                                                 .Spr = mvarOperator
                                                 .Authorised = 1
                                                 .CRDr = 1
-                                                .InsertUpdateRecord(EnumClass.DataUpdateEnum.Add)
+                                                .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                             End With
                                         Catch ex As Exception
                                         Finally
@@ -664,7 +664,7 @@ Partial Public Class bStandingInstruction
                                                 objDailyTransactions.LedgerNumber = objDailyTransactions.Accounts.Ledger
                                                 objDailyTransactions.AcType = gAcType(objRemParam.CommissionPLAC)
                                                 objDailyTransactions.ServiceTaxVoucherInfo = objDailyTransactions.RemitDetails.CalcServiceTaxVoucherInfo
-                                                objDailyTransactions.InsertUpdateRecord(EnumClass.DataUpdateEnum.Add)
+                                                objDailyTransactions.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
 
                                                 ' Both the system-calculated commission and the
                                                 ' amount posted are recorded.
@@ -691,7 +691,7 @@ Partial Public Class bStandingInstruction
                                                 objDailyTransactions.BranchCode = oRow("BranchCode")
                                                 objDailyTransactions.LedgerNumber = objDailyTransactions.Accounts.Ledger
                                                 objDailyTransactions.AcType = gAcType(objRemParam.ExchangePLAC)
-                                                objDailyTransactions.InsertUpdateRecord(EnumClass.DataUpdateEnum.Add)
+                                                objDailyTransactions.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
 
                                                 AddRecToIncomeLekage(EnumServicePremType.Exchange, objDailyTransactions.BranchCode, objDailyTransactions.TrnDate, objDailyTransactions.TrnAuto, oRow("DebitAcno"), objDailyTransactions.AcNo, objDailyTransactions.CrDr, objDailyTransactions.Particulars, EnumCharges.ChargesEnum.DDDDExchRecAgainst, oRow("DDExchPattern").ToString, oRow("DDExchSubPattern").ToString, IIf(IsDBNull(oRow("SysCalcExchange")), 0, oRow("SysCalcExchange")), objDailyTransactions.Amount, Amount, 0)
                                             Else
@@ -722,7 +722,7 @@ Partial Public Class bStandingInstruction
                                                 Case EnumDebitTo.RTGS
                                                     objDailyTransactions.VoucherType = EnumClass.VoucherTypesEnum.INTERBANKRTGSDRAFTISSUE
                                             End Select
-                                            objDailyTransactions.InsertUpdateRecord(EnumClass.DataUpdateEnum.Add)
+                                            objDailyTransactions.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                         End If
                                     End If
                                 Case Else
@@ -763,7 +763,7 @@ Partial Public Class bStandingInstruction
                                         Else
                                             objDailyTransactions.VoucherType = EnumClass.VoucherTypesEnum.PAYMENT
                                         End If
-                                        objDailyTransactions.InsertUpdateRecord(EnumClass.DataUpdateEnum.Add)
+                                        objDailyTransactions.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                         If drbase = EnumClass.BaseTypeEnum.Borrowings AndAlso strSchNature = "D" Then
                                             objDailyTransactions.Accounts.DepositMaster.GetRecord(CDbl(oRow("DebitAcno")), cnt, 0, Nothing, 0, 0)
                                             objDailyTransactions.SaveDepositTransaction(0, False, 0)
@@ -791,7 +791,7 @@ Partial Public Class bStandingInstruction
                                         objDailyTransactions.TrnProcessType = EnumClass.TransProcessEnum.SI
                                         objDailyTransactions.VoucherType = EnumClass.VoucherTypesEnum.PAYMENT
                                         objDailyTransactions.ServiceTaxVoucherInfo = oRow("STSIChargesVoucherInfo") & ""
-                                        objDailyTransactions.InsertUpdateRecord(EnumClass.DataUpdateEnum.Add)
+                                        objDailyTransactions.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
 
                                         AddRecToIncomeLekage(1, objDailyTransactions.BranchCode, objDailyTransactions.TrnDate, objDailyTransactions.TrnAuto, oRow("DebitAcno"), objDailyTransactions.AcNo, objDailyTransactions.CrDr, objDailyTransactions.Particulars, EnumCharges.ChargesEnum.SICharges, oRow("SIChargesCode").ToString, oRow("SICHGSubPatt").ToString, IIf(IsDBNull(oRow("SysCalcSICharges")), 0, oRow("SysCalcSICharges")), objDailyTransactions.Amount, Amount, 0)
 
@@ -868,7 +868,7 @@ EndLoop:
                             objDailyTransactions.CrDr = EnumClass.TransactionNatureEnum.SIDebit
                             objDailyTransactions.Particulars = "SI No.: " & oRow("Code") & " SI Unexecution Charges"
                             objDailyTransactions.VoucherType = EnumClass.VoucherTypesEnum.PAYMENT
-                            objDailyTransactions.InsertUpdateRecord(EnumClass.DataUpdateEnum.Add)
+                            objDailyTransactions.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                         End If
                         If objDailyTransactions.Accounts.GetRecord(intBMAcntNoExec, Nothing, 0, 0, True, True) Then
                             objDailyTransactions.Amount = oRow("UnExecutionChg")
@@ -881,7 +881,7 @@ EndLoop:
                             objDailyTransactions.Particulars = "SI No.: " & oRow("Code") & " SI Unexecution Charges"
                             objDailyTransactions.VoucherType = EnumClass.VoucherTypesEnum.PAYMENT
                             objDailyTransactions.ServiceTaxVoucherInfo = oRow("STUnExecChgVoucherInfo") & ""
-                            objDailyTransactions.InsertUpdateRecord(EnumClass.DataUpdateEnum.Add)
+                            objDailyTransactions.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                             objDailyTransactions.ServiceTaxVoucherInfo = ""
                         End If
 

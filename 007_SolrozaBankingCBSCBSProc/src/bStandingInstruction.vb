@@ -4,7 +4,7 @@ Option Explicit On
 Imports System.Data.SqlClient
 Imports iCBSData.ClsMain.enumConnectionType
 Imports iCBSData.ClsMain
-Imports iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports Microsoft.VisualBasic.Compatibility
 Imports System.Math
 Imports System.Net.Mail

@@ -328,10 +328,10 @@ Public Class bStatementByEmail
         Dim rst As Boolean
         Try
             lBSBS = New dStatementByEmail
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.InsertMode Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 If rsMain Is Nothing Then rsMain = New DataTable
             End If
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.InsertMode Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' Replaces rsMain with the data layer's table for account 0, so the new row takes
                 ' that table's columns.
                 Call GetRecord(0)

@@ -8,7 +8,7 @@ Partial Public Class bStatistics
     ''' and description columns, then the list's extra columns, then the risk fields. Each pass
     ''' picks its columns by StatCode, so every column it names must exist in the loaded table.
     ''' </summary>
-    Private Sub FillProperties(ByVal StatCode As EnumClass.spStatictics)
+    Private Sub FillProperties(ByVal StatCode As iEnumClass.spStatictics)
         ' With no table loaded, all fields keep their current values and nothing is raised.
         If rsMain Is Nothing Then Exit Sub
         Dim objrs As DataRow
@@ -21,7 +21,7 @@ Partial Public Class bStatistics
         Try
             ' Charges is keyed by ChargesNo and every other list by Code, so Code is left
             ' unchanged for Charges.
-            If StatCode = EnumClass.spStatictics.Charges Then
+            If StatCode = iEnumClass.spStatictics.Charges Then
                 ' IIf evaluates both arguments, so the column is read even when it is DBNull. A
                 ' missing column, or a value that will not convert to the field's type, throws and
                 ' is wrapped below.
@@ -32,23 +32,23 @@ Partial Public Class bStatistics
             ' Only the first matching branch sets the description. The column differs by list:
             ' Name, Charges, Descr, companyname, GuaranteeType, institutionname, Pilgrimname or
             ' DESCRIPTION.
-            If StatCode = EnumClass.spStatictics.InsuranceCompany Or StatCode = EnumClass.spStatictics.InsuranceType Then
+            If StatCode = iEnumClass.spStatictics.InsuranceCompanyMst Or StatCode = iEnumClass.spStatictics.InsuranceType Then
                 Descr = IIf(IsDBNull(objrs("Name")), "", objrs("Name"))
-            ElseIf StatCode = EnumClass.spStatictics.Charges Then
+            ElseIf StatCode = iEnumClass.spStatictics.Charges Then
                 Charges = IIf(IsDBNull(objrs("Charges")), "", objrs("Charges"))
-            ElseIf StatCode = EnumClass.spStatictics.Account_Type Or StatCode = EnumClass.spStatictics.Activity Or StatCode = EnumClass.spStatictics.AnalysisCode1 Or StatCode = EnumClass.spStatictics.AnalysisCode2 Or StatCode = EnumClass.spStatictics.AnalysisCode3 Or StatCode = EnumClass.spStatictics.AnalysisCode4 Or StatCode = EnumClass.spStatictics.business_sector Or StatCode = EnumClass.spStatictics.Business_Sector_Supporting Or StatCode = EnumClass.spStatictics.Currency Or StatCode = EnumClass.spStatictics.Customer_Relationship Or StatCode = EnumClass.spStatictics.EconomicAnalysis Or StatCode = EnumClass.spStatictics.EconomicSector Or StatCode = EnumClass.spStatictics.EconomicSubSector Or StatCode = EnumClass.spStatictics.EmployeeCategory Or StatCode = EnumClass.spStatictics.Function_Code Or StatCode = EnumClass.spStatictics.liability Or StatCode = EnumClass.spStatictics.NatureOfBusiness Or StatCode = EnumClass.spStatictics.NatureOfBusiness1 Or StatCode = EnumClass.spStatictics.NatureOfBusiness2 Or StatCode = EnumClass.spStatictics.Organization_Code Or StatCode = EnumClass.spStatictics.PrefSourceofFinancing Or StatCode = EnumClass.spStatictics.Regulatory_Group_Part_1 Or StatCode = EnumClass.spStatictics.Regulatory_Group_Part_2 Or StatCode = EnumClass.spStatictics.Regulatory_Group_Part_3 Or StatCode = EnumClass.spStatictics.CollateralType Or StatCode = EnumClass.spStatictics.NPAAssetType Or StatCode = EnumClass.spStatictics.ProvisionClassificationCategory Or StatCode = EnumClass.spStatictics.InterestPaymentTable Then
+            ElseIf StatCode = iEnumClass.spStatictics.AccountType Or StatCode = iEnumClass.spStatictics.ActivityCode Or StatCode = iEnumClass.spStatictics.AnalysisCode1 Or StatCode = iEnumClass.spStatictics.AnalysisCode2 Or StatCode = iEnumClass.spStatictics.AnalysisCode3 Or StatCode = iEnumClass.spStatictics.AnalysisCode4 Or StatCode = iEnumClass.spStatictics.business_sector Or StatCode = iEnumClass.spStatictics.Business_Sector_Supporting Or StatCode = iEnumClass.spStatictics.Currency Or StatCode = iEnumClass.spStatictics.Customer_Relationship Or StatCode = iEnumClass.spStatictics.EconomicAnalysis Or StatCode = iEnumClass.spStatictics.EconomicSector Or StatCode = iEnumClass.spStatictics.EconomicSubSector Or StatCode = iEnumClass.spStatictics.EmployeeCategory Or StatCode = iEnumClass.spStatictics.Function_Code Or StatCode = iEnumClass.spStatictics.liability Or StatCode = iEnumClass.spStatictics.NatureOfBusiness Or StatCode = iEnumClass.spStatictics.NatureOfBusiness1 Or StatCode = iEnumClass.spStatictics.NatureOfBusiness2 Or StatCode = iEnumClass.spStatictics.Organization_Code Or StatCode = iEnumClass.spStatictics.PrefSourceofFinancing Or StatCode = iEnumClass.spStatictics.Regulatory_Group_Part_1 Or StatCode = iEnumClass.spStatictics.Regulatory_Group_Part_2 Or StatCode = iEnumClass.spStatictics.Regulatory_Group_Part_3 Or StatCode = iEnumClass.spStatictics.CollateralType Or StatCode = iEnumClass.spStatictics.NPAAssetType Or StatCode = iEnumClass.spStatictics.ProvisionClassificationCategory Or StatCode = iEnumClass.spStatictics.InterestPaymentTable Then
                 Descr = IIf(IsDBNull(objrs("Descr")), "", objrs("Descr"))
-            ElseIf StatCode = EnumClass.spStatictics.bank Or StatCode = EnumClass.spStatictics.business_sector_detail Then
+            ElseIf StatCode = iEnumClass.spStatictics.bank Or StatCode = iEnumClass.spStatictics.business_sector_detail Then
                 IBCompanyName = IIf(IsDBNull(objrs("companyname")), "", objrs("companyname"))
-            ElseIf StatCode = EnumClass.spStatictics.UploadGuaranteeBank Then
+            ElseIf StatCode = iEnumClass.spStatictics.UploadGuaranteeBank Then
                 GuaranteeType = IIf(IsDBNull(objrs("GuaranteeType")), "", objrs("GuaranteeType"))
-            ElseIf StatCode = EnumClass.spStatictics.FinancialInstitution Then
+            ElseIf StatCode = iEnumClass.spStatictics.FinancialInstitution Then
                 IBInstitutionName = IIf(IsDBNull(objrs("institutionname")), "", objrs("institutionname"))
-            ElseIf StatCode = EnumClass.spStatictics.AdminAreas Then
+            ElseIf StatCode = iEnumClass.spStatictics.AdminAreas Then
                 IBPilgrimName = IIf(IsDBNull(objrs("Pilgrimname")), "", objrs("Pilgrimname"))
-            ElseIf StatCode = EnumClass.spStatictics.AssetType Or StatCode = EnumClass.spStatictics.Countries Then
+            ElseIf StatCode = iEnumClass.spStatictics.AssetType Or StatCode = iEnumClass.spStatictics.Country Then
                 Descr = IIf(IsDBNull(objrs("DESCRIPTION")), "", objrs("DESCRIPTION"))
-            ElseIf StatCode = EnumClass.spStatictics.BankAccountNature Then
+            ElseIf StatCode = iEnumClass.spStatictics.BankAccountNature Then
                 ' BankAccountNature sets no description, only these two flags.
                 RefNoRequired = IIf(IsDBNull(objrs("RefNoRequired")), 0, objrs("RefNoRequired"))
                 RefNoUnique = IIf(IsDBNull(objrs("RefNoUnique")), 0, objrs("RefNoUnique"))
@@ -62,9 +62,9 @@ Partial Public Class bStatistics
             ' example, InsuranceCompany gets Descr from Name and InsuranceCompanyCode from
             ' CompCode.
             Select Case StatCode
-                Case EnumClass.spStatictics.Assets
+                Case iEnumClass.spStatictics.Assets
                     StockRequired = IIf(IsDBNull(objrs("StockRequired")), 0, objrs("StockRequired"))
-                Case EnumClass.spStatictics.ClearanceMode
+                Case iEnumClass.spStatictics.ClearanceMode
                     BaseCode = IIf(IsDBNull(objrs("BaseCode")), 0, objrs("BaseCode"))
                     InsuranceReqd = IIf(IsDBNull(objrs("InsuranceReqd")), 0, objrs("InsuranceReqd"))
                     ' ClearanceMode defaults DisplayCode to 0, while Area below defaults it to an
@@ -84,14 +84,14 @@ Partial Public Class bStatistics
                     Margin = IIf(IsDBNull(objrs("Margin")), 0, objrs("Margin"))
                     SecurityRateVariance = IIf(IsDBNull(objrs("SecurityRateVariance")), 0, objrs("SecurityRateVariance"))
                     SecVarianceApplyToStaff = IIf(IsDBNull(objrs("SecVarianceApplyToStaff")), 0, objrs("SecVarianceApplyToStaff"))
-                Case EnumClass.spStatictics.AgeGroup
+                Case iEnumClass.spStatictics.AgeGroup
                     LowerAge = IIf(IsDBNull(objrs("LowerAge")), 0, objrs("LowerAge"))
                     HigherAge = IIf(IsDBNull(objrs("HigherAge")), 0, objrs("HigherAge"))
                     IsJoint = IIf(IsDBNull(objrs("Joint")), 0, objrs("Joint"))
                     IsMinor = IIf(IsDBNull(objrs("Minor")), 0, objrs("Minor"))
-                Case EnumClass.spStatictics.Religion
+                Case iEnumClass.spStatictics.Religion
                     ReligionCode = IIf(IsDBNull(objrs("ReligionCode")), 0, objrs("ReligionCode"))
-                Case EnumClass.spStatictics.AccountCharges
+                Case iEnumClass.spStatictics.AccountCharges
                     Applicable = IIf(IsDBNull(objrs("Applicable")), 0, objrs("Applicable"))
                     Monthly = IIf(IsDBNull(objrs("Monthly")), 0, objrs("Monthly"))
                     HalfYearly = IIf(IsDBNull(objrs("HalfYearly")), 0, objrs("HalfYearly"))
@@ -101,76 +101,76 @@ Partial Public Class bStatistics
                     Staff = IIf(IsDBNull(objrs("Staff")), 0, objrs("Staff"))
                     SeniorCitizen = IIf(IsDBNull(objrs("SeniorCitizen")), 0, objrs("SeniorCitizen"))
                     IntInd = IIf(IsDBNull(objrs("IntInd")), 0, objrs("IntInd"))
-                Case EnumClass.spStatictics.InterestRateIndicator
+                Case iEnumClass.spStatictics.InterestRateIndicator
                     RelationWithMinor = IIf(IsDBNull(objrs("RelationWithMinor")), 0, objrs("RelationWithMinor"))
                     MultipleRelation = IIf(IsDBNull(objrs("MultipleRelation")), 0, objrs("MultipleRelation"))
-                Case EnumClass.spStatictics.Area
+                Case iEnumClass.spStatictics.Area
                     StartCode = IIf(IsDBNull(objrs("StartCode")), 0, objrs("StartCode"))
                     EndCode = IIf(IsDBNull(objrs("EndCode")), 0, objrs("EndCode"))
                     DisplayCode = IIf(IsDBNull(objrs("DisplayCode")), "", objrs("DisplayCode"))
                     MRTPCode = IIf(IsDBNull(objrs("MRTPCode")), 0, objrs("MRTPCode"))
                     WeakerCodeReq = IIf(IsDBNull(objrs("WeakerCodeReq")), 0, objrs("WeakerCodeReq"))
-                Case EnumClass.spStatictics.Branch
+                Case iEnumClass.spStatictics.Branch
                     StartCode = IIf(IsDBNull(objrs("StartCode")), 0, objrs("StartCode"))
                     EndCode = IIf(IsDBNull(objrs("EndCode")), 0, objrs("EndCode"))
-                Case EnumClass.spStatictics.CustomerCategory
+                Case iEnumClass.spStatictics.CustomerCategory
                     ClientType = IIf(IsDBNull(objrs("ClientType")), 0, objrs("ClientType"))
-                Case EnumClass.spStatictics.ProductCategory
+                Case iEnumClass.spStatictics.ProductCategory
                     BullionType = IIf(IsDBNull(objrs("BullionType")), 0, objrs("BullionType"))
-                Case EnumClass.spStatictics.Nationality
+                Case iEnumClass.spStatictics.Nationality
                     Nationality = IIf(IsDBNull(objrs("Nationality")), "", objrs("Nationality"))
                     NameLocal = IIf(IsDBNull(objrs("NameLocal")), "", objrs("NameLocal"))
                     ShortCode = IIf(IsDBNull(objrs("ShortCode")), "", objrs("ShortCode"))
-                Case EnumClass.spStatictics.ChitFund
+                Case iEnumClass.spStatictics.ChitFund
                     Limit = IIf(IsDBNull(objrs("Limit")), 0, objrs("Limit"))
                     Rate = IIf(IsDBNull(objrs("Rate")), 0, objrs("Rate"))
                     Member = IIf(IsDBNull(objrs("Member")), 0, objrs("Member"))
                     FormType = IIf(IsDBNull(objrs("FormType")), 0, objrs("FormType"))
-                Case EnumClass.spStatictics.LinkedScheme
+                Case iEnumClass.spStatictics.LinkedScheme
                     Indicator = IIf(IsDBNull(objrs("Indicator")), 0, objrs("Indicator"))
-                Case EnumClass.spStatictics.InsuranceCompany
+                Case iEnumClass.spStatictics.InsuranceCompanyMst
                     InsuranceCompanyCode = IIf(IsDBNull(objrs("CompCode")), 0, objrs("CompCode"))
-                Case EnumClass.spStatictics.InsuranceType
+                Case iEnumClass.spStatictics.InsuranceType
                     PositionInCompany = IIf(IsDBNull(objrs("PositionInCompany")), 0, objrs("PositionInCompany"))
                     CustNo = IIf(IsDBNull(objrs("CustNo")), 0, objrs("CustNo"))
                     ' The raw value, DBNull included, goes to GetDateForDB with no IsDBNull check
                     ' here.
                     FromDate = GetDateForDB(objrs("FromDate"))
                     ToDate = GetDateForDB(objrs("ToDate"))
-                Case EnumClass.spStatictics.PinCode
+                Case iEnumClass.spStatictics.PinCode
                     mCity = IIf(IsDBNull(objrs("CityCode")), 0, objrs("CityCode"))
-                Case EnumClass.spStatictics.Charges
+                Case iEnumClass.spStatictics.Charges
                     PLACNo = IIf(IsDBNull(objrs("PLACNo")), 0, objrs("PLACNo"))
                     Opr = IIf(IsDBNull(objrs("Opr")), 0, objrs("Opr"))
                     ' A missing EntryTime stays DBNull.Value rather than becoming a default date.
                     EntryTime = IIf(IsDBNull(objrs("EntryTime")), DBNull.Value, objrs("EntryTime"))
                     Status = IIf(IsDBNull(objrs("Status")), 0, objrs("Status"))
-                Case EnumClass.spStatictics.occupation
+                Case iEnumClass.spStatictics.Occupation
                     OccupationCode = IIf(IsDBNull(objrs("OccupationCode")), 0, objrs("OccupationCode"))
-                Case EnumClass.spStatictics.Constitution
+                Case iEnumClass.spStatictics.Constitution
                     ClassificationCode = IIf(IsDBNull(objrs("ClassificationCode")), 0, objrs("ClassificationCode"))
                     CatType = IIf(IsDBNull(objrs("constType")), "", objrs("constType"))
-                Case EnumClass.spStatictics.CardType
+                Case iEnumClass.spStatictics.CardTypeMaster
                     CardLimitAmount = IIf(IsDBNull(objrs("CardLimitAmount")), 0, objrs("CardLimitAmount"))
                     ExpiryMonths = IIf(IsDBNull(objrs("ExpiryMonths")), 0, objrs("ExpiryMonths"))
                     SwitchCode = IIf(IsDBNull(objrs("SwitchCode")), 0, objrs("SwitchCode"))
                     LimitCount = IIf(IsDBNull(objrs("LimitCount")), 0, objrs("LimitCount"))
                     Active = IIf(IsDBNull(objrs("Active")), 0, objrs("Active"))
-                Case EnumClass.spStatictics.CustomerType
+                Case iEnumClass.spStatictics.CustomerType
                     CustomerType = IIf(IsDBNull(objrs("CustomerType")), 0, objrs("CustomerType"))
                     CatType = IIf(IsDBNull(objrs("CatType")), "", objrs("CatType"))
                 ' These lists share the GL account column while their descriptions come from
                 ' different branches above. LoanProductTable reads Descr and LangId through the
                 ' final Else.
-                Case EnumClass.spStatictics.LoanProductTable, EnumClass.spStatictics.bank, EnumClass.spStatictics.FinancialInstitution, EnumClass.spStatictics.AdminAreas, EnumClass.spStatictics.business_sector_detail, EnumClass.spStatictics.UploadGuaranteeBank
+                Case iEnumClass.spStatictics.LoanProductTable, iEnumClass.spStatictics.bank, iEnumClass.spStatictics.FinancialInstitution, iEnumClass.spStatictics.AdminAreas, iEnumClass.spStatictics.business_sector_detail, iEnumClass.spStatictics.UploadGuaranteeBank
                     GLACNo = IIf(IsDBNull(objrs("GLAccountNo")), 0, objrs("GLAccountNo"))
-                Case EnumClass.spStatictics.AssetType
+                Case iEnumClass.spStatictics.AssetType
                     Indicator = IIf(IsDBNull(objrs("type")), 0, objrs("type"))
             End Select
             ' This is outside the Select because Constitution already has a Case there, and a
             ' Select runs only its first matching Case. Constitution therefore gets both its
             ' classification fields and these risk fields.
-            If StatCode = EnumClass.spStatictics.Nature_of_Account Or StatCode = EnumClass.spStatictics.Constitution Then
+            If StatCode = iEnumClass.spStatictics.Nature_of_Account Or StatCode = iEnumClass.spStatictics.Constitution Then
                 RiskType = IIf(IsDBNull(objrs("RiskType")), 0, objrs("RiskType"))
                 RiskScore = IIf(IsDBNull(objrs("RiskScore")), 0, objrs("RiskScore"))
             End If

@@ -18,7 +18,7 @@ Partial Public Class bStatistics
     ''' LangId: zero means the current UI culture name, anything else means "en-US". When rsMain
     ''' is Nothing the method does nothing and raises nothing.
     ''' </summary>
-    Private Sub FillRs(ByVal StatCode As spStatictics, ByRef UpdateMode As DataUpdateEnum, ByVal PEnUS As Integer)
+    Private Sub FillRs(ByVal StatCode As iEnumClass.spStatictics, ByRef UpdateMode As DataUpdateEnum, ByVal PEnUS As Integer)
         Dim AllowHis As Boolean
         ' With no table loaded, neither a row nor a history entry is produced, and no error is
         ' raised.
@@ -38,7 +38,7 @@ Partial Public Class bStatistics
 
                 ' Only CBSInsert creates a row. Every other DataUpdateEnum value takes the
                 ' modification path.
-                If UpdateMode = DataUpdateEnum.CBSInsert Then
+                If UpdateMode = DataUpdateEnum.Insert Then
                     rstTemp = rsMain.NewRow
                     If AllowHis Then
                         If Not IsDate(dWorkingDate) OrElse dWorkingDate = CDate("00:00:00") Then
@@ -61,7 +61,7 @@ Partial Public Class bStatistics
                     If objHist Is Nothing Then
                         objHist = New bChangeHistory
                     End If
-                    If StatCode = spStatictics.cInsuranceCompanyCode Or StatCode = spStatictics.cCompanyShareholderAssociation Then
+                    If StatCode = iEnumClass.spStatictics.InsuranceCompanyMst Or StatCode = iEnumClass.spStatictics.cCompanyShareholderAssociation Then
                         If AllowHis Then
                             If rstTemp("Name").ToString.Trim.ToUpper <> CStr("" & Descr).Trim.ToUpper Then
                                 objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Name", rstTemp("Name").ToString, "Old Name: " & rstTemp("Name").ToString, Descr, "New Name: " & Descr, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
@@ -69,7 +69,7 @@ Partial Public Class bStatistics
                         End If
                         ' An empty Descr is stored as DBNull.
                         rstTemp("Name") = IIf(Descr = "", DBNull.Value, Descr)
-                    ElseIf StatCode = spStatictics.cChargeType Then
+                    ElseIf StatCode = iEnumClass.spStatictics.cChargeType Then
                         If AllowHis Then
                             If rstTemp("Charges").ToString.Trim.ToUpper <> CStr("" & Charges).Trim.ToUpper Then
                                 objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Charges", rstTemp("Charges").ToString, "Old Charges: " & rstTemp("Charges").ToString, Charges, "New Name: " & Charges, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
@@ -77,7 +77,7 @@ Partial Public Class bStatistics
                         End If
                         ' On insert an empty Charges is stored as DBNull.
                         rstTemp("Charges") = IIf(Charges = "", DBNull.Value, Charges)
-                    ElseIf StatCode = spStatictics.cIBCompanyTable Or StatCode = spStatictics.cTFCompanyTable Then
+                    ElseIf StatCode = iEnumClass.spStatictics.cIBCompanyTable Or StatCode = iEnumClass.spStatictics.cTFCompanyTable Then
                         If AllowHis Then
                             If rstTemp("companyname").ToString.Trim.ToUpper <> CStr("" & IBCompanyName).Trim.ToUpper Then
                                 objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "companyname", rstTemp("companyname").ToString, "Old companyname: " & rstTemp("companyname").ToString, IBCompanyName, "New companyname: " & IBCompanyName, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
@@ -85,28 +85,28 @@ Partial Public Class bStatistics
                         End If
                         ' Stored as given, with no DBNull for empty text.
                         rstTemp("companyname") = IBCompanyName
-                    ElseIf StatCode = spStatictics.cGuaranteeType Then
+                    ElseIf StatCode = iEnumClass.spStatictics.cGuaranteeType Then
                         If AllowHis Then
                             If rstTemp("GuaranteeType").ToString.Trim.ToUpper <> CStr("" & GuaranteeType).Trim.ToUpper Then
                                 objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "GuaranteeType", rstTemp("GuaranteeType").ToString, "Old GuaranteeType: " & rstTemp("GuaranteeType").ToString, GuaranteeType, "New GuaranteeType: " & GuaranteeType, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                         End If
                         rstTemp("GuaranteeType") = GuaranteeType
-                    ElseIf StatCode = spStatictics.cInstitution Then
+                    ElseIf StatCode = iEnumClass.spStatictics.cInstitution Then
                         If AllowHis Then
                             If rstTemp("institutionname").ToString.Trim.ToUpper <> CStr("" & IBInstitutionName).Trim.ToUpper Then
                                 objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "institutionname", rstTemp("institutionname").ToString, "Old institutionname: " & rstTemp("institutionname").ToString, IBInstitutionName, "New institutionname: " & IBInstitutionName, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                         End If
                         rstTemp("institutionname") = IBInstitutionName
-                    ElseIf StatCode = spStatictics.cPilgrims Then
+                    ElseIf StatCode = iEnumClass.spStatictics.cPilgrims Then
                         If AllowHis Then
                             If rstTemp("Pilgrimname").ToString.Trim.ToUpper <> CStr("" & IBPilgrimName).Trim.ToUpper Then
                                 objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Pilgrimname", rstTemp("Pilgrimname").ToString, "Old Pilgrimname: " & rstTemp("Pilgrimname").ToString, IBPilgrimName, "New Pilgrimname: " & IBPilgrimName, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                         End If
                         rstTemp("Pilgrimname") = IBPilgrimName
-                    ElseIf StatCode = spStatictics.cEventsTable Or StatCode = spStatictics.cNotesEventsTable Then
+                    ElseIf StatCode = iEnumClass.spStatictics.cEventsTable Or StatCode = iEnumClass.spStatictics.cNotesEventsTable Then
                         If AllowHis Then
                             If rstTemp("Description").ToString.Trim.ToUpper <> CStr("" & Descr).Trim.ToUpper Then
                                 objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Description", rstTemp("Description").ToString, "Old Description: " & rstTemp("Description").ToString, Descr, "New Description: " & Descr, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
@@ -114,7 +114,7 @@ Partial Public Class bStatistics
                         End If
                         ' Stored as given, with no DBNull for empty text.
                         rstTemp("Description") = Descr
-                    ElseIf StatCode = spStatictics.cVouchers Then
+                    ElseIf StatCode = iEnumClass.spStatictics.cVouchers Then
                         If AllowHis Then
                             If Val(rstTemp("RefNoRequired").ToString) <> RefNoRequired Then
                                 objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "RefNoRequired", rstTemp("RefNoRequired").ToString, "Old RefNoRequired: " & rstTemp("RefNoRequired").ToString, RefNoRequired, "New RefNoRequired: " & RefNoRequired, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
@@ -152,43 +152,43 @@ Partial Public Class bStatistics
                     ' step. Otherwise an insert and a later update of the same table would
                     ' disagree on whether LangId is written. Or and And here do not
                     ' short-circuit, so every comparison is evaluated.
-                    If Not (StatCode = spStatictics.cInsuranceCompanyCode Or _
-                    StatCode = spStatictics.cChargeType Or _
-                    StatCode = spStatictics.cCode4) And _
-                    StatCode <> spStatictics.cIBCompanyTable And _
-                    StatCode <> spStatictics.cInstitution And _
-                        StatCode <> spStatictics.cTFCompanyTable And _
-                        StatCode <> spStatictics.cPilgrims And _
-                        StatCode <> spStatictics.cGuaranteeType And _
-                        StatCode <> spStatictics.cEventsTable And _
-                        StatCode <> spStatictics.cNotesEventsTable And _
-                        StatCode <> spStatictics.cTransactionCode And _
-                        StatCode <> spStatictics.cSweep And _
-                        StatCode <> spStatictics.cRevokeform And _
-                        StatCode <> spStatictics.cInstituteNotesMaster And _
-                        StatCode <> spStatictics.cAlertErrorCodes And _
-                        StatCode <> spStatictics.cCustomerDedupeCriteria And _
-                        StatCode <> spStatictics.cEntityAttributeFlags And _
-                        StatCode <> spStatictics.cCDDEventLOG And _
-                        StatCode <> spStatictics.cDirectorScreeningList And _
-                        StatCode <> spStatictics.cInstitutions And _
-                        StatCode <> spStatictics.cIslamicSwitchCodes And _
-                        StatCode <> spStatictics.cDepreciationAppreciation And _
-                        StatCode <> spStatictics.cAccountType And _
-                        StatCode <> spStatictics.cAccountSchemeType And _
-                        StatCode <> spStatictics.cCurrency And _
-                        StatCode <> spStatictics.cAccountClassification And _
-                        StatCode <> spStatictics.cRemittanceType And _
-                        StatCode <> spStatictics.cKeyMapforProducts And _
-                        StatCode <> spStatictics.cTradeProduct And _
-                        StatCode <> spStatictics.cSwiftMsgType And _
-                        StatCode <> spStatictics.cCountry And _
-                        StatCode <> spStatictics.cTradeBancs And _
-                        StatCode <> spStatictics.cFinacleScriptMaster And _
-                        StatCode <> spStatictics.cScriptMaster And _
-                        StatCode <> spStatictics.cPurposeCode And _
-                        StatCode <> spStatictics.cSourceOfFunds And _
-                        StatCode <> spStatictics.cDocumentType Then
+                    If Not (StatCode = iEnumClass.spStatictics.InsuranceCompanyMst Or _
+                    StatCode = iEnumClass.spStatictics.cChargeType Or _
+                    StatCode = iEnumClass.spStatictics.cCode4) And _
+                    StatCode <> iEnumClass.spStatictics.cIBCompanyTable And _
+                    StatCode <> iEnumClass.spStatictics.cInstitution And _
+                        StatCode <> iEnumClass.spStatictics.cTFCompanyTable And _
+                        StatCode <> iEnumClass.spStatictics.cPilgrims And _
+                        StatCode <> iEnumClass.spStatictics.cGuaranteeType And _
+                        StatCode <> iEnumClass.spStatictics.cEventsTable And _
+                        StatCode <> iEnumClass.spStatictics.cNotesEventsTable And _
+                        StatCode <> iEnumClass.spStatictics.cTransactionCode And _
+                        StatCode <> iEnumClass.spStatictics.cSweep And _
+                        StatCode <> iEnumClass.spStatictics.cRevokeform And _
+                        StatCode <> iEnumClass.spStatictics.cInstituteNotesMaster And _
+                        StatCode <> iEnumClass.spStatictics.cAlertErrorCodes And _
+                        StatCode <> iEnumClass.spStatictics.cCustomerDedupeCriteria And _
+                        StatCode <> iEnumClass.spStatictics.cEntityAttributeFlags And _
+                        StatCode <> iEnumClass.spStatictics.cCDDEventLOG And _
+                        StatCode <> iEnumClass.spStatictics.cDirectorScreeningList And _
+                        StatCode <> iEnumClass.spStatictics.cInstitutions And _
+                        StatCode <> iEnumClass.spStatictics.cIslamicSwitchCodes And _
+                        StatCode <> iEnumClass.spStatictics.cDepreciationAppreciation And _
+                        StatCode <> iEnumClass.spStatictics.AccountType And _
+                        StatCode <> iEnumClass.spStatictics.cAccountSchemeType And _
+                        StatCode <> iEnumClass.spStatictics.cCurrency And _
+                        StatCode <> iEnumClass.spStatictics.cAccountClassification And _
+                        StatCode <> iEnumClass.spStatictics.cRemittanceType And _
+                        StatCode <> iEnumClass.spStatictics.cKeyMapforProducts And _
+                        StatCode <> iEnumClass.spStatictics.cTradeProduct And _
+                        StatCode <> iEnumClass.spStatictics.cSwiftMsgType And _
+                        StatCode <> iEnumClass.spStatictics.Country And _
+                        StatCode <> iEnumClass.spStatictics.cTradeBancs And _
+                        StatCode <> iEnumClass.spStatictics.cFinacleScriptMaster And _
+                        StatCode <> iEnumClass.spStatictics.cScriptMaster And _
+                        StatCode <> iEnumClass.spStatictics.Purpose And _
+                        StatCode <> iEnumClass.spStatictics.cSourceOfFunds And _
+                        StatCode <> iEnumClass.spStatictics.DocumentTypeMst Then
                         If PEnUS = 0 Then
                             If AllowHis Then
                                 If rstTemp("LangId").ToString.Trim.ToUpper <> CStr("" & sLanguage).Trim.ToUpper Then
@@ -210,14 +210,14 @@ Partial Public Class bStatistics
                     ' Extra columns per table on insert, using the same groups as the update
                     ' branch. Only the first matching Case runs.
                     Select Case StatCode
-                        Case spStatictics.cSecurity
+                        Case iEnumClass.spStatictics.cSecurity
                             If AllowHis Then
                                 If Val(rstTemp("StockRequired").ToString) <> StockRequired Then
                                     objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "StockRequired", Val(rstTemp("StockRequired").ToString), "Old StockRequired: " & Val(rstTemp("StockRequired").ToString), StockRequired, "New StockRequired: " & StockRequired, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("StockRequired") = StockRequired
-                        Case spStatictics.cKyc
+                        Case iEnumClass.spStatictics.cKyc
                             If AllowHis Then
                                 If Val(rstTemp("BaseCode").ToString) <> BaseCode Then
                                     objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "BaseCode", Val(rstTemp("BaseCode").ToString), "Old BaseCode: " & Val(rstTemp("BaseCode").ToString), BaseCode, "New BaseCode: " & BaseCode, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
@@ -262,7 +262,7 @@ Partial Public Class bStatistics
                             rstTemp("Margin") = Margin
                             rstTemp("SecurityRateVariance") = SecurityRateVariance
                             rstTemp("SecVarianceApplyToStaff") = SecVarianceApplyToStaff
-                        Case spStatictics.cInterest
+                        Case iEnumClass.spStatictics.cInterest
                             If AllowHis Then
                                 If Val(rstTemp("LowerAge").ToString) <> LowerAge Then
                                     objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "LowerAge", Val(rstTemp("LowerAge").ToString), "Old LowerAge: " & Val(rstTemp("LowerAge").ToString), LowerAge, "New LowerAge: " & LowerAge, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
@@ -287,14 +287,14 @@ Partial Public Class bStatistics
                                 End If
                             End If
                             rstTemp("Minor") = IsMinor
-                        Case spStatictics.cReligion
+                        Case iEnumClass.spStatictics.Religion
                             If AllowHis Then
                                 If Val(rstTemp("ReligionCode").ToString) <> ReligionCode Then
                                     objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "ReligionCode", Val(rstTemp("ReligionCode").ToString), "Old ReligionCode: " & Val(rstTemp("ReligionCode").ToString), ReligionCode, "New ReligionCode: " & ReligionCode, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("ReligionCode") = ReligionCode
-                        Case spStatictics.cRelation
+                        Case iEnumClass.spStatictics.Relation
                             If AllowHis Then
                                 If Val(rstTemp("RelationWithMinor").ToString) <> RelationWithMinor Then
                                     objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "RelationWithMinor", Val(rstTemp("RelationWithMinor").ToString), "Old RelationWithMinor: " & Val(rstTemp("RelationWithMinor").ToString), RelationWithMinor, "New RelationWithMinor: " & RelationWithMinor, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
@@ -307,7 +307,7 @@ Partial Public Class bStatistics
                                 End If
                             End If
                             rstTemp("MultipleRelation") = MultipleRelation
-                        Case spStatictics.cCustomerProfile
+                        Case iEnumClass.spStatictics.cCustomerProfile
                             If AllowHis Then
                                 If Math.Abs(IIf(IsDBNull(rstTemp("Applicable")), 0, rstTemp("Applicable"))) <> Applicable Then
                                     objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Applicable", Val(rstTemp("Applicable").ToString), "Old Applicable: " & Val(rstTemp("Applicable").ToString), Applicable, "New Applicable: " & Applicable, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
@@ -358,7 +358,7 @@ Partial Public Class bStatistics
                             rstTemp("SeniorCitizen") = SeniorCitizen
                             ' IntInd goes into the new row with no comparison.
                             rstTemp("IntInd") = IntInd
-                        Case spStatictics.cProductCode
+                        Case iEnumClass.spStatictics.cProductCode
                             If AllowHis Then
                                 If Val(rstTemp("StartCode").ToString) <> StartCode Then
                                     objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "StartCode", Val(rstTemp("StartCode").ToString), "Old StartCode: " & Val(rstTemp("StartCode").ToString), StartCode, "New StartCode: " & StartCode, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
@@ -401,7 +401,7 @@ Partial Public Class bStatistics
                                 End If
                             End If
                             rstTemp("RiskType") = RiskType
-                        Case spStatictics.cOtherProductCode
+                        Case iEnumClass.spStatictics.cOtherProductCode
                             If AllowHis Then
                                 If Val(rstTemp("StartCode").ToString) <> StartCode Then
                                     objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "StartCode", Val(rstTemp("StartCode").ToString), "Old StartCode: " & Val(rstTemp("StartCode").ToString), StartCode, "New StartCode: " & StartCode, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
@@ -414,21 +414,21 @@ Partial Public Class bStatistics
                                 End If
                             End If
                             rstTemp("EndCode") = EndCode
-                        Case spStatictics.cClientType
+                        Case iEnumClass.spStatictics.cClientType
                             If AllowHis Then
                                 If Val(rstTemp("ClientType").ToString) <> ClientType Then
                                     objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "ClientType", Val(rstTemp("ClientType").ToString), "Old ClientType: " & Val(rstTemp("ClientType").ToString), ClientType, "New ClientType: " & ClientType, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("ClientType") = ClientType
-                        Case spStatictics.cBullion
+                        Case iEnumClass.spStatictics.cBullion
                             If AllowHis Then
                                 If Val(rstTemp("BullionType").ToString) <> BullionType Then
                                     objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "BullionType", Val(rstTemp("BullionType").ToString), "Old BullionType: " & Val(rstTemp("BullionType").ToString), BullionType, "New BullionType: " & BullionType, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("BullionType") = BullionType
-                        Case spStatictics.cNationality
+                        Case iEnumClass.spStatictics.cNationality
                             If AllowHis Then
                                 If rstTemp("Nationality").ToString.Trim.ToUpper <> CStr("" & Nationality).Trim.ToUpper Then
                                     objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Nationality", rstTemp("Nationality").ToString.Trim, "Old Nationality: " & rstTemp("Nationality").ToString.Trim, CStr("" & Nationality).Trim, "New Nationality: " & CStr("" & Nationality).Trim, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
@@ -447,7 +447,7 @@ Partial Public Class bStatistics
                                 End If
                             End If
                             rstTemp("ShortCode") = ShortCode
-                        Case spStatictics.cPrimeLendingRate
+                        Case iEnumClass.spStatictics.cPrimeLendingRate
                             If AllowHis Then
                                 If Val(rstTemp("Limit").ToString) <> CDbl(Limit) Then
                                     objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Limit", Val(rstTemp("Limit").ToString), "Old Limit: " & Val(rstTemp("Limit").ToString), Limit, "New Limit: " & Limit, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
@@ -468,14 +468,14 @@ Partial Public Class bStatistics
                             rstTemp("Member") = Member
                             ' FormType goes into the new row with no comparison.
                             rstTemp("FormType") = FormType
-                        Case spStatictics.cCreditCardLimit
+                        Case iEnumClass.spStatictics.cCreditCardLimit
                             If AllowHis Then
                                 If Val(rstTemp("Indicator").ToString) <> Indicator Then
                                     objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Indicator", Val(rstTemp("Indicator").ToString), "Old Indicator: " & Val(rstTemp("Indicator").ToString), Indicator, "New Indicator: " & Indicator, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("Indicator") = Indicator
-                        Case spStatictics.cInsuranceCompanyCode
+                        Case iEnumClass.spStatictics.InsuranceCompanyMst
                             If AllowHis Then
                                 If Val(rstTemp("CompCode").ToString) <> InsuranceCompanyCode Then
                                     ' The insurance company code goes into CompCode, while its
@@ -484,7 +484,7 @@ Partial Public Class bStatistics
                                 End If
                             End If
                             rstTemp("CompCode") = InsuranceCompanyCode
-                        Case spStatictics.cCompanyShareholderAssociation
+                        Case iEnumClass.spStatictics.cCompanyShareholderAssociation
                             If AllowHis Then
                                 If rstTemp("PositionInCompany").ToString.Trim.ToUpper <> CStr("" & PositionInCompany).Trim.ToUpper Then
                                     objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "PositionInCompany", rstTemp("PositionInCompany").ToString.Trim, "Old PositionInCompany: " & rstTemp("PositionInCompany").ToString.Trim, CStr("" & PositionInCompany).Trim, "New PositionInCompany: " & CStr("" & PositionInCompany).Trim, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
@@ -502,14 +502,14 @@ Partial Public Class bStatistics
                             ' Both dates pass through GetDateForDB before being stored.
                             rstTemp("FromDate") = GetDateForDB(FromDate)
                             rstTemp("ToDate") = GetDateForDB(ToDate)
-                        Case spStatictics.cCity
+                        Case iEnumClass.spStatictics.cCity
                             If AllowHis Then
                                 If Val(rstTemp("CityCode").ToString) <> City Then
                                     objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "CityCode", Val(rstTemp("CityCode").ToString), "Old City: " & Val(rstTemp("CityCode").ToString), City, "New City: " & City, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("CityCode") = City
-                        Case spStatictics.cChargeType
+                        Case iEnumClass.spStatictics.cChargeType
                             If AllowHis Then
                                 If Val(rstTemp("PLACNo").ToString) <> PLACNo Then
                                     objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "PLACNo", Val(rstTemp("PLACNo").ToString), "Old PLACNo: " & Val(rstTemp("PLACNo").ToString), PLACNo, "New PLACNo: " & PLACNo, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
@@ -536,21 +536,21 @@ Partial Public Class bStatistics
                             rstTemp("Status") = Status
                         ' Holiday maintenance and the five company, guarantee, institution and
                         ' pilgrim tables all store GLAccountNo.
-                        Case spStatictics.cIBCompanyTable, spStatictics.cGuaranteeType, spStatictics.cInstitution, spStatictics.cPilgrims, spStatictics.cTFCompanyTable, spStatictics.cHolidayMaintenance
+                        Case iEnumClass.spStatictics.cIBCompanyTable, iEnumClass.spStatictics.cGuaranteeType, iEnumClass.spStatictics.cInstitution, iEnumClass.spStatictics.cPilgrims, iEnumClass.spStatictics.cTFCompanyTable, iEnumClass.spStatictics.cHolidayMaintenance
                             If AllowHis Then
                                 If Val(rstTemp("GLAccountNo").ToString) <> GLACNo Then
                                     objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "GLAccountNo", Val(rstTemp("GLAccountNo").ToString), "Old GLAccountNo: " & Val(rstTemp("GLAccountNo").ToString), GLACNo, "New GLAccountNo: " & GLACNo, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("GLAccountNo") = GLACNo
-                        Case spStatictics.cOccupation
+                        Case iEnumClass.spStatictics.Occupation
                             If AllowHis Then
                                 If Val(rstTemp("OccupationCode").ToString) <> OccupationCode Then
                                     objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "OccupationCode", Val(rstTemp("OccupationCode").ToString), "Old OccupationCode: " & Val(rstTemp("OccupationCode").ToString), OccupationCode, "New OccupationCode: " & OccupationCode, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("OccupationCode") = OccupationCode
-                        Case spStatictics.cGoodCode
+                        Case iEnumClass.spStatictics.cGoodCode
                             If AllowHis Then
                                 If Val(rstTemp("ClassificationCode").ToString) <> ClassificationCode Then
                                     objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "ClassificationCode", Val(rstTemp("ClassificationCode").ToString), "Old ClassificationCode: " & Val(rstTemp("ClassificationCode").ToString), ClassificationCode, "New ClassificationCode: " & ClassificationCode, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
@@ -572,7 +572,7 @@ Partial Public Class bStatistics
                                 End If
                             End If
                             rstTemp("RiskType") = RiskType
-                        Case spStatictics.cCardData
+                        Case iEnumClass.spStatictics.cCardData
                             If AllowHis Then
                                 If Val(rstTemp("CardLimitAmount").ToString) <> CDbl(CardLimitAmount) Then
                                     objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "CardLimitAmount", Val(rstTemp("CardLimitAmount").ToString), "Old CardLimitAmount: " & Val(rstTemp("CardLimitAmount").ToString), CardLimitAmount, "New CardLimitAmount: " & CardLimitAmount, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
@@ -603,7 +603,7 @@ Partial Public Class bStatistics
                                 End If
                             End If
                             rstTemp("Active") = Active
-                        Case spStatictics.cCustType
+                        Case iEnumClass.spStatictics.cCustType
                             If AllowHis Then
                                 If Val(rstTemp("CustomerType").ToString) <> CustomerType Then
                                     objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "CustomerType", Val(rstTemp("CustomerType").ToString), "Old CustomerType: " & Val(rstTemp("CustomerType").ToString), CustomerType, "New CustomerType: " & CustomerType, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
@@ -612,7 +612,7 @@ Partial Public Class bStatistics
                             rstTemp("CustomerType") = CustomerType
                             ' CatType is trimmed before storing. A Nothing value throws.
                             rstTemp("CatType") = CatType.Trim
-                        Case spStatictics.cEventsTable
+                        Case iEnumClass.spStatictics.cEventsTable
                             If AllowHis Then
                                 ' Type applies only to cEventsTable, not to cNotesEventsTable.
                                 If Val(rstTemp("Type").ToString) <> Type Then
@@ -623,7 +623,7 @@ Partial Public Class bStatistics
                     End Select
                     ' Sector and industry-type tables get RiskScore and RiskType here, outside
                     ' the Select, because no Case above matches them.
-                    If StatCode = spStatictics.cSector Or StatCode = spStatictics.cIndustryType Then
+                    If StatCode = iEnumClass.spStatictics.cSector Or StatCode = iEnumClass.spStatictics.cIndustryType Then
                         If AllowHis Then
                             If Val(rstTemp("RiskScore").ToString) <> RiskScore Then
                                 objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "RiskScore", Val(rstTemp("RiskScore").ToString), "Old RiskScore: " & Val(rstTemp("RiskScore").ToString), RiskScore, "New RiskScore: " & RiskScore, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
@@ -657,38 +657,38 @@ Partial Public Class bStatistics
                     ' untouched. An empty table throws here, and the Catch below rethrows it
                     ' through VSTLError.
                     rstTemp = rsMain.Rows(0)
-                    If StatCode = spStatictics.cInsuranceCompanyCode Or _
-                        StatCode = spStatictics.cCode4 Or _
-                        StatCode = spStatictics.cTransactionCode Or StatCode = spStatictics.cSweep Or StatCode = spStatictics.cRevokeform Or StatCode = spStatictics.cInstituteNotesMaster Or _
-                        StatCode = spStatictics.cAlertErrorCodes Or _
-                        StatCode = spStatictics.cCustomerDedupeCriteria Or _
-                        StatCode = spStatictics.cEntityAttributeFlags Or _
-                        StatCode = spStatictics.cCDDEventLOG Or _
-                        StatCode = spStatictics.cDirectorScreeningList Or _
-                        StatCode = spStatictics.cInstitutions Or _
-                        StatCode = spStatictics.cIslamicSwitchCodes Or _
-                        StatCode = spStatictics.cDepreciationAppreciation Or _
-                        StatCode = spStatictics.cAccountType Or _
-                        StatCode = spStatictics.cAccountSchemeType Or _
-                        StatCode = spStatictics.cCurrency Or _
-                        StatCode = spStatictics.cAccountClassification Or _
-                        StatCode = spStatictics.cRemittanceType Or _
-                        StatCode = spStatictics.cKeyMapforProducts Or _
-                        StatCode = spStatictics.cTradeProduct Or _
-                        StatCode = spStatictics.cSwiftMsgType Or _
-                        StatCode = spStatictics.cCountry Or _
-                        StatCode = spStatictics.cTradeBancs Or _
-                        StatCode = spStatictics.cFinacleScriptMaster Or _
-                        StatCode = spStatictics.cScriptMaster Or _
-                        StatCode = spStatictics.cPurposeCode Or _
-                        StatCode = spStatictics.cSourceOfFunds Or _
-                        StatCode = spStatictics.cDocumentType Then
+                    If StatCode = iEnumClass.spStatictics.InsuranceCompanyMst Or _
+                        StatCode = iEnumClass.spStatictics.cCode4 Or _
+                        StatCode = iEnumClass.spStatictics.cTransactionCode Or StatCode = iEnumClass.spStatictics.cSweep Or StatCode = iEnumClass.spStatictics.cRevokeform Or StatCode = iEnumClass.spStatictics.cInstituteNotesMaster Or _
+                        StatCode = iEnumClass.spStatictics.cAlertErrorCodes Or _
+                        StatCode = iEnumClass.spStatictics.cCustomerDedupeCriteria Or _
+                        StatCode = iEnumClass.spStatictics.cEntityAttributeFlags Or _
+                        StatCode = iEnumClass.spStatictics.cCDDEventLOG Or _
+                        StatCode = iEnumClass.spStatictics.cDirectorScreeningList Or _
+                        StatCode = iEnumClass.spStatictics.cInstitutions Or _
+                        StatCode = iEnumClass.spStatictics.cIslamicSwitchCodes Or _
+                        StatCode = iEnumClass.spStatictics.cDepreciationAppreciation Or _
+                        StatCode = iEnumClass.spStatictics.AccountType Or _
+                        StatCode = iEnumClass.spStatictics.cAccountSchemeType Or _
+                        StatCode = iEnumClass.spStatictics.cCurrency Or _
+                        StatCode = iEnumClass.spStatictics.cAccountClassification Or _
+                        StatCode = iEnumClass.spStatictics.cRemittanceType Or _
+                        StatCode = iEnumClass.spStatictics.cKeyMapforProducts Or _
+                        StatCode = iEnumClass.spStatictics.cTradeProduct Or _
+                        StatCode = iEnumClass.spStatictics.cSwiftMsgType Or _
+                        StatCode = iEnumClass.spStatictics.Country Or _
+                        StatCode = iEnumClass.spStatictics.cTradeBancs Or _
+                        StatCode = iEnumClass.spStatictics.cFinacleScriptMaster Or _
+                        StatCode = iEnumClass.spStatictics.cScriptMaster Or _
+                        StatCode = iEnumClass.spStatictics.Purpose Or _
+                        StatCode = iEnumClass.spStatictics.cSourceOfFunds Or _
+                        StatCode = iEnumClass.spStatictics.DocumentTypeMst Then
                         ' iFirstCode keys every history entry written below. Both this branch
                         ' and the Else read the row's Code column. Only cChargeType reads
                         ' ChargesNo instead. The key comes from the stored row, not from the
                         ' Code property, so it names the row as it was loaded.
                         iFirstCode = rstTemp("Code")
-                    ElseIf StatCode = spStatictics.cChargeType Then
+                    ElseIf StatCode = iEnumClass.spStatictics.cChargeType Then
                         iFirstCode = rstTemp("ChargesNo")
                     Else
                         iFirstCode = rstTemp("Code")
@@ -701,7 +701,7 @@ Partial Public Class bStatistics
                     If objHist Is Nothing Then
                         objHist = New bChangeHistory
                     End If
-                    If StatCode = spStatictics.cInsuranceCompanyCode Or StatCode = spStatictics.cCompanyShareholderAssociation Then
+                    If StatCode = iEnumClass.spStatictics.InsuranceCompanyMst Or StatCode = iEnumClass.spStatictics.cCompanyShareholderAssociation Then
                         ' On update, every column follows the same order: compare the stored
                         ' value with the new one, add a history entry if they differ, then
                         ' assign. Assigning first would make the old and new values equal and
@@ -718,14 +718,14 @@ Partial Public Class bStatistics
                         ' description goes into Name, not Descr. An empty Descr is stored as
                         ' DBNull.
                         rstTemp("Name") = IIf(Descr = "", DBNull.Value, Descr)
-                    ElseIf StatCode = spStatictics.cChargeType Then
+                    ElseIf StatCode = iEnumClass.spStatictics.cChargeType Then
                         If rstTemp("Charges").ToString.Trim.ToUpper <> CStr("" & Charges).Trim.ToUpper Then
                             objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Charges", rstTemp("Charges").ToString, "Old Charges: " & rstTemp("Charges").ToString, Charges, "New Name: " & Charges, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                         End If
                         ' On update the Charges text is stored exactly as given, with no
                         ' DBNull for empty text.
                         rstTemp("Charges") = Charges
-                    ElseIf StatCode = spStatictics.cIBCompanyTable Or StatCode = spStatictics.cTFCompanyTable Then
+                    ElseIf StatCode = iEnumClass.spStatictics.cIBCompanyTable Or StatCode = iEnumClass.spStatictics.cTFCompanyTable Then
                         ' IB and TF company tables keep their description in companyname. The
                         ' value is stored as given, so empty text stays empty rather than
                         ' becoming DBNull.
@@ -733,29 +733,29 @@ Partial Public Class bStatistics
                             objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "companyname", rstTemp("companyname").ToString, "Old companyname: " & rstTemp("companyname").ToString, IBCompanyName, "New companyname: " & IBCompanyName, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                         End If
                         rstTemp("companyname") = IBCompanyName
-                    ElseIf StatCode = spStatictics.cGuaranteeType Then
+                    ElseIf StatCode = iEnumClass.spStatictics.cGuaranteeType Then
                         If rstTemp("GuaranteeType").ToString.Trim.ToUpper <> CStr("" & GuaranteeType).Trim.ToUpper Then
                             objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "GuaranteeType", rstTemp("GuaranteeType").ToString, "Old GuaranteeType: " & rstTemp("GuaranteeType").ToString, GuaranteeType, "New GuaranteeType: " & GuaranteeType, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                         End If
                         rstTemp("GuaranteeType") = GuaranteeType
-                    ElseIf StatCode = spStatictics.cInstitution Then
+                    ElseIf StatCode = iEnumClass.spStatictics.cInstitution Then
                         If rstTemp("institutionname").ToString.Trim.ToUpper <> CStr("" & IBInstitutionName).Trim.ToUpper Then
                             objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "institutionname", rstTemp("institutionname").ToString, "Old institutionname: " & rstTemp("institutionname").ToString, IBInstitutionName, "New institutionname: " & IBInstitutionName, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                         End If
                         rstTemp("institutionname") = IBInstitutionName
-                    ElseIf StatCode = spStatictics.cPilgrims Then
+                    ElseIf StatCode = iEnumClass.spStatictics.cPilgrims Then
                         If rstTemp("Pilgrimname").ToString.Trim.ToUpper <> CStr("" & IBPilgrimName).Trim.ToUpper Then
                             objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Pilgrimname", rstTemp("Pilgrimname").ToString, "Old Pilgrimname: " & rstTemp("Pilgrimname").ToString, IBPilgrimName, "New Pilgrimname: " & IBPilgrimName, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                         End If
                         rstTemp("Pilgrimname") = IBPilgrimName
-                    ElseIf StatCode = spStatictics.cEventsTable Or StatCode = spStatictics.cNotesEventsTable Then
+                    ElseIf StatCode = iEnumClass.spStatictics.cEventsTable Or StatCode = iEnumClass.spStatictics.cNotesEventsTable Then
                         ' Events and notes-events tables keep their text in Description. An
                         ' empty Descr is stored as empty text, not DBNull.
                         If rstTemp("Description").ToString.Trim.ToUpper <> CStr("" & Descr).Trim.ToUpper Then
                             objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Description", rstTemp("Description").ToString, "Old Description: " & rstTemp("Description").ToString, Descr, "New Description: " & Descr, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                         End If
                         rstTemp("Description") = Descr
-                    ElseIf StatCode = spStatictics.cVouchers Then
+                    ElseIf StatCode = iEnumClass.spStatictics.cVouchers Then
                         ' Flag columns are compared with Val on the stored text. DBNull gives
                         ' "", and Val("") is 0, so a null stored value counts as equal to a
                         ' new value of 0 and adds no entry. The history entry still records
@@ -791,43 +791,43 @@ Partial Public Class bStatistics
                     ' Same table set as the insert branch, which makes an update write LangId
                     ' exactly where an insert does. Adding a table to one list means adding it
                     ' to the other.
-                    If Not (StatCode = spStatictics.cInsuranceCompanyCode Or _
-                    StatCode = spStatictics.cChargeType Or _
-                    StatCode = spStatictics.cCode4) And _
-                    StatCode <> spStatictics.cIBCompanyTable And _
-                    StatCode <> spStatictics.cTFCompanyTable And _
-                    StatCode <> spStatictics.cInstitution And _
-                        StatCode <> spStatictics.cPilgrims And _
-                        StatCode <> spStatictics.cGuaranteeType And _
-                        StatCode <> spStatictics.cEventsTable And _
-                        StatCode <> spStatictics.cNotesEventsTable And _
-                        StatCode <> spStatictics.cTransactionCode And _
-                        StatCode <> spStatictics.cSweep And _
-                        StatCode <> spStatictics.cRevokeform And _
-                        StatCode <> spStatictics.cInstituteNotesMaster And _
-                        StatCode <> spStatictics.cAlertErrorCodes And _
-                        StatCode <> spStatictics.cCustomerDedupeCriteria And _
-                        StatCode <> spStatictics.cEntityAttributeFlags And _
-                        StatCode <> spStatictics.cCDDEventLOG And _
-                        StatCode <> spStatictics.cDirectorScreeningList And _
-                        StatCode <> spStatictics.cInstitutions And _
-                        StatCode <> spStatictics.cIslamicSwitchCodes And _
-                        StatCode <> spStatictics.cDepreciationAppreciation And _
-                        StatCode <> spStatictics.cAccountType And _
-                        StatCode <> spStatictics.cAccountSchemeType And _
-                        StatCode <> spStatictics.cCurrency And _
-                        StatCode <> spStatictics.cAccountClassification And _
-                        StatCode <> spStatictics.cRemittanceType And _
-                        StatCode <> spStatictics.cKeyMapforProducts And _
-                        StatCode <> spStatictics.cTradeProduct And _
-                        StatCode <> spStatictics.cSwiftMsgType And _
-                        StatCode <> spStatictics.cCountry And _
-                        StatCode <> spStatictics.cTradeBancs And _
-                        StatCode <> spStatictics.cFinacleScriptMaster And _
-                        StatCode <> spStatictics.cScriptMaster And _
-                        StatCode <> spStatictics.cPurposeCode And _
-                        StatCode <> spStatictics.cSourceOfFunds And _
-                        StatCode <> spStatictics.cDocumentType Then
+                    If Not (StatCode = iEnumClass.spStatictics.InsuranceCompanyMst Or _
+                    StatCode = iEnumClass.spStatictics.cChargeType Or _
+                    StatCode = iEnumClass.spStatictics.cCode4) And _
+                    StatCode <> iEnumClass.spStatictics.cIBCompanyTable And _
+                    StatCode <> iEnumClass.spStatictics.cTFCompanyTable And _
+                    StatCode <> iEnumClass.spStatictics.cInstitution And _
+                        StatCode <> iEnumClass.spStatictics.cPilgrims And _
+                        StatCode <> iEnumClass.spStatictics.cGuaranteeType And _
+                        StatCode <> iEnumClass.spStatictics.cEventsTable And _
+                        StatCode <> iEnumClass.spStatictics.cNotesEventsTable And _
+                        StatCode <> iEnumClass.spStatictics.cTransactionCode And _
+                        StatCode <> iEnumClass.spStatictics.cSweep And _
+                        StatCode <> iEnumClass.spStatictics.cRevokeform And _
+                        StatCode <> iEnumClass.spStatictics.cInstituteNotesMaster And _
+                        StatCode <> iEnumClass.spStatictics.cAlertErrorCodes And _
+                        StatCode <> iEnumClass.spStatictics.cCustomerDedupeCriteria And _
+                        StatCode <> iEnumClass.spStatictics.cEntityAttributeFlags And _
+                        StatCode <> iEnumClass.spStatictics.cCDDEventLOG And _
+                        StatCode <> iEnumClass.spStatictics.cDirectorScreeningList And _
+                        StatCode <> iEnumClass.spStatictics.cInstitutions And _
+                        StatCode <> iEnumClass.spStatictics.cIslamicSwitchCodes And _
+                        StatCode <> iEnumClass.spStatictics.cDepreciationAppreciation And _
+                        StatCode <> iEnumClass.spStatictics.AccountType And _
+                        StatCode <> iEnumClass.spStatictics.cAccountSchemeType And _
+                        StatCode <> iEnumClass.spStatictics.cCurrency And _
+                        StatCode <> iEnumClass.spStatictics.cAccountClassification And _
+                        StatCode <> iEnumClass.spStatictics.cRemittanceType And _
+                        StatCode <> iEnumClass.spStatictics.cKeyMapforProducts And _
+                        StatCode <> iEnumClass.spStatictics.cTradeProduct And _
+                        StatCode <> iEnumClass.spStatictics.cSwiftMsgType And _
+                        StatCode <> iEnumClass.spStatictics.Country And _
+                        StatCode <> iEnumClass.spStatictics.cTradeBancs And _
+                        StatCode <> iEnumClass.spStatictics.cFinacleScriptMaster And _
+                        StatCode <> iEnumClass.spStatictics.cScriptMaster And _
+                        StatCode <> iEnumClass.spStatictics.Purpose And _
+                        StatCode <> iEnumClass.spStatictics.cSourceOfFunds And _
+                        StatCode <> iEnumClass.spStatictics.DocumentTypeMst Then
                         ' PEnUS 0 takes the thread's UI culture. For example, a thread running
                         ' under "fr-FR" stores "fr-FR". Any other PEnUS value stores "en-US"
                         ' whatever the culture.
@@ -853,12 +853,12 @@ Partial Public Class bStatistics
                     ' CompCode. Tables with no Case here get only the description and, where
                     ' allowed, LangId.
                     Select Case StatCode
-                        Case spStatictics.cSecurity
+                        Case iEnumClass.spStatictics.cSecurity
                             If Val(rstTemp("StockRequired").ToString) <> StockRequired Then
                                 objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "StockRequired", Val(rstTemp("StockRequired").ToString), "Old StockRequired: " & Val(rstTemp("StockRequired").ToString), StockRequired, "New StockRequired: " & StockRequired, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("StockRequired") = StockRequired
-                        Case spStatictics.cKyc
+                        Case iEnumClass.spStatictics.cKyc
                             If Val(rstTemp("BaseCode").ToString) <> BaseCode Then
                                 objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "BaseCode", Val(rstTemp("BaseCode").ToString), "Old BaseCode: " & Val(rstTemp("BaseCode").ToString), BaseCode, "New BaseCode: " & BaseCode, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
@@ -894,7 +894,7 @@ Partial Public Class bStatistics
                             rstTemp("Margin") = Margin
                             rstTemp("SecurityRateVariance") = SecurityRateVariance
                             rstTemp("SecVarianceApplyToStaff") = SecVarianceApplyToStaff
-                        Case spStatictics.cInterest
+                        Case iEnumClass.spStatictics.cInterest
                             If Val(rstTemp("LowerAge").ToString) <> LowerAge Then
                                 objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "LowerAge", Val(rstTemp("LowerAge").ToString), "Old LowerAge: " & Val(rstTemp("LowerAge").ToString), LowerAge, "New LowerAge: " & LowerAge, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
@@ -911,12 +911,12 @@ Partial Public Class bStatistics
                                 objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Minor", Val(rstTemp("Minor").ToString), "Old IsMinor: " & Val(rstTemp("Minor").ToString), IsMinor, "New IsMinor: " & IsMinor, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("Minor") = IsMinor
-                        Case spStatictics.cReligion
+                        Case iEnumClass.spStatictics.Religion
                             If Val(rstTemp("ReligionCode").ToString) <> ReligionCode Then
                                 objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "ReligionCode", Val(rstTemp("ReligionCode").ToString), "Old ReligionCode: " & Val(rstTemp("ReligionCode").ToString), ReligionCode, "New ReligionCode: " & ReligionCode, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("ReligionCode") = ReligionCode
-                        Case spStatictics.cCustomerProfile
+                        Case iEnumClass.spStatictics.cCustomerProfile
                             ' Math.Abs makes a stored -1 compare equal to a new 1, so the same
                             ' flag held in either form adds no entry. IIf evaluates both of
                             ' its branches, so rstTemp("Applicable") is read even when it is
@@ -958,7 +958,7 @@ Partial Public Class bStatistics
                             rstTemp("SeniorCitizen") = SeniorCitizen
                             ' IntInd is written without a history entry in either branch.
                             rstTemp("IntInd") = IntInd
-                        Case spStatictics.cRelation
+                        Case iEnumClass.spStatictics.Relation
                             If Val(rstTemp("RelationWithMinor").ToString) <> RelationWithMinor Then
                                 objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "RelationWithMinor", Val(rstTemp("RelationWithMinor").ToString), "Old RelationWithMinor: " & Val(rstTemp("RelationWithMinor").ToString), RelationWithMinor, "New RelationWithMinor: " & RelationWithMinor, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
@@ -967,7 +967,7 @@ Partial Public Class bStatistics
                                 objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "MultipleRelation", Val(rstTemp("MultipleRelation").ToString), "Old MultipleRelation: " & Val(rstTemp("MultipleRelation").ToString), MultipleRelation, "New MultipleRelation: " & MultipleRelation, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("MultipleRelation") = MultipleRelation
-                        Case spStatictics.cProductCode
+                        Case iEnumClass.spStatictics.cProductCode
                             If Val(rstTemp("StartCode").ToString) <> StartCode Then
                                 objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "StartCode", Val(rstTemp("StartCode").ToString), "Old StartCode: " & Val(rstTemp("StartCode").ToString), StartCode, "New StartCode: " & StartCode, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
@@ -1000,7 +1000,7 @@ Partial Public Class bStatistics
                                 End If
                             End If
                             rstTemp("RiskType") = RiskType
-                        Case spStatictics.cOtherProductCode
+                        Case iEnumClass.spStatictics.cOtherProductCode
                             If Val(rstTemp("StartCode").ToString) <> StartCode Then
                                 objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "StartCode", Val(rstTemp("StartCode").ToString), "Old StartCode: " & Val(rstTemp("StartCode").ToString), StartCode, "New StartCode: " & StartCode, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
@@ -1009,17 +1009,17 @@ Partial Public Class bStatistics
                                 objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "EndCode", Val(rstTemp("EndCode").ToString), "Old EndCode: " & Val(rstTemp("EndCode").ToString), EndCode, "New EndCode: " & EndCode, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("EndCode") = EndCode
-                        Case spStatictics.cClientType
+                        Case iEnumClass.spStatictics.cClientType
                             If Val(rstTemp("ClientType").ToString) <> ClientType Then
                                 objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "ClientType", Val(rstTemp("ClientType").ToString), "Old ClientType: " & Val(rstTemp("ClientType").ToString), ClientType, "New ClientType: " & ClientType, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("ClientType") = ClientType
-                        Case spStatictics.cBullion
+                        Case iEnumClass.spStatictics.cBullion
                             If Val(rstTemp("BullionType").ToString) <> BullionType Then
                                 objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "BullionType", Val(rstTemp("BullionType").ToString), "Old BullionType: " & Val(rstTemp("BullionType").ToString), BullionType, "New BullionType: " & BullionType, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("BullionType") = BullionType
-                        Case spStatictics.cNationality
+                        Case iEnumClass.spStatictics.cNationality
                             If rstTemp("Nationality").ToString.Trim.ToUpper <> CStr("" & Nationality).Trim.ToUpper Then
                                 ' The history entry records trimmed text on both sides, while
                                 ' the line below stores Nationality untrimmed. The logged
@@ -1039,7 +1039,7 @@ Partial Public Class bStatistics
                             End If
                             ' Stored as given, without trimming.
                             rstTemp("ShortCode") = ShortCode
-                        Case spStatictics.cPrimeLendingRate
+                        Case iEnumClass.spStatictics.cPrimeLendingRate
                             ' Val reads the text only up to the first character it cannot
                             ' parse, and it takes only "." as the decimal point. For example,
                             ' Val("12.5") is 12.5 and Val("12,5") is 12. If Limit holds text
@@ -1061,19 +1061,19 @@ Partial Public Class bStatistics
                             rstTemp("Member") = Member
                             ' FormType is written without a history entry in either branch.
                             rstTemp("FormType") = FormType
-                        Case spStatictics.cCreditCardLimit
+                        Case iEnumClass.spStatictics.cCreditCardLimit
                             If Val(rstTemp("Indicator").ToString) <> Indicator Then
                                 objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Indicator", Val(rstTemp("Indicator").ToString), "Old Indicator: " & Val(rstTemp("Indicator").ToString), Indicator, "New Indicator: " & Indicator, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("Indicator") = Indicator
-                        Case spStatictics.cInsuranceCompanyCode
+                        Case iEnumClass.spStatictics.InsuranceCompanyMst
                             ' Compared numerically through Val. The history labels call it
                             ' InsuranceCompanyCode although the column is CompCode.
                             If Val(rstTemp("CompCode").ToString) <> InsuranceCompanyCode Then
                                 objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "CompCode", Val(rstTemp("CompCode").ToString), "Old InsuranceCompanyCode: " & Val(rstTemp("CompCode").ToString), InsuranceCompanyCode, "New InsuranceCompanyCode: " & InsuranceCompanyCode, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("CompCode") = InsuranceCompanyCode
-                        Case spStatictics.cCompanyShareholderAssociation
+                        Case iEnumClass.spStatictics.cCompanyShareholderAssociation
                             If rstTemp("PositionInCompany").ToString.Trim.ToUpper <> CStr("" & PositionInCompany).Trim.ToUpper Then
                                 objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "PositionInCompany", rstTemp("PositionInCompany").ToString.Trim, "Old PositionInCompany: " & rstTemp("PositionInCompany").ToString.Trim, CStr("" & PositionInCompany).Trim, "New PositionInCompany: " & CStr("" & PositionInCompany).Trim, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
@@ -1091,7 +1091,7 @@ Partial Public Class bStatistics
                             ' neither is compared or logged.
                             rstTemp("FromDate") = GetDateForDB(FromDate)
                             rstTemp("ToDate") = GetDateForDB(ToDate)
-                        Case spStatictics.cCity
+                        Case iEnumClass.spStatictics.cCity
                             ' The entry names the column CityCode, while its old and new
                             ' labels say City.
                             If Val(rstTemp("CityCode").ToString) <> City Then
@@ -1101,7 +1101,7 @@ Partial Public Class bStatistics
                         ' The charge key ChargesNo is not written on update, because it was
                         ' read above as the history key. Only PLAcNo, Opr, EntryTime and
                         ' Status change.
-                        Case spStatictics.cChargeType
+                        Case iEnumClass.spStatictics.cChargeType
                             If Val(rstTemp("PLACNo").ToString) <> PLACNo Then
                                 objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "PLACNo", Val(rstTemp("PLACNo").ToString), "Old PLACNo: " & Val(rstTemp("PLACNo").ToString), PLACNo, "New PLACNo: " & PLACNo, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
@@ -1129,12 +1129,12 @@ Partial Public Class bStatistics
                         ' GLAccountNo is shared by six tables. cHolidayMaintenance is not
                         ' matched in the description chain above, so it also gets Descr and
                         ' LangId.
-                        Case spStatictics.cHolidayMaintenance, spStatictics.cGuaranteeType, spStatictics.cIBCompanyTable, spStatictics.cInstitution, spStatictics.cPilgrims, spStatictics.cTFCompanyTable
+                        Case iEnumClass.spStatictics.cHolidayMaintenance, iEnumClass.spStatictics.cGuaranteeType, iEnumClass.spStatictics.cIBCompanyTable, iEnumClass.spStatictics.cInstitution, iEnumClass.spStatictics.cPilgrims, iEnumClass.spStatictics.cTFCompanyTable
                             If Val(rstTemp("GLAccountNo").ToString) <> GLACNo Then
                                 objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "GLAccountNo", Val(rstTemp("GLAccountNo").ToString), "Old GLAccountNo: " & Val(rstTemp("GLAccountNo").ToString), GLACNo, "New GLAccountNo: " & GLACNo, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("GLAccountNo") = GLACNo
-                        Case spStatictics.cOccupation
+                        Case iEnumClass.spStatictics.Occupation
                             If Val(rstTemp("OccupationCode").ToString) <> OccupationCode Then
                                 objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "OccupationCode", Val(rstTemp("OccupationCode").ToString), "Old OccupationCode: " & Val(rstTemp("OccupationCode").ToString), OccupationCode, "New OccupationCode: " & OccupationCode, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
@@ -1144,7 +1144,7 @@ Partial Public Class bStatistics
                                     objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "RiskScore", Val(rstTemp("RiskScore").ToString), "Old RiskScore: " & Val(rstTemp("RiskScore").ToString), RiskScore, "New RiskScore: " & RiskScore, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
-                        Case spStatictics.cGoodCode
+                        Case iEnumClass.spStatictics.cGoodCode
                             If Val(rstTemp("ClassificationCode").ToString) <> ClassificationCode Then
                                 objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "ClassificationCode", Val(rstTemp("ClassificationCode").ToString), "Old ClassificationCode: " & Val(rstTemp("ClassificationCode").ToString), ClassificationCode, "New ClassificationCode: " & ClassificationCode, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
@@ -1165,7 +1165,7 @@ Partial Public Class bStatistics
                                 End If
                             End If
                             rstTemp("RiskType") = RiskType
-                        Case spStatictics.cCardData
+                        Case iEnumClass.spStatictics.cCardData
                             If Val(rstTemp("CardLimitAmount").ToString) <> CDbl(CardLimitAmount) Then
                                 objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "CardLimitAmount", Val(rstTemp("CardLimitAmount").ToString), "Old CardLimitAmount: " & Val(rstTemp("CardLimitAmount").ToString), CardLimitAmount, "New CardLimitAmount: " & CardLimitAmount, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
@@ -1186,7 +1186,7 @@ Partial Public Class bStatistics
                                 objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Active", Val(rstTemp("Active").ToString), "Old Active: " & Val(rstTemp("Active").ToString), Active, "New Active: " & Active, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("Active") = Active
-                        Case spStatictics.cCustType
+                        Case iEnumClass.spStatictics.cCustType
                             If Val(rstTemp("CustomerType").ToString) <> CustomerType Then
                                 objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "CustomerType", Val(rstTemp("CustomerType").ToString), "Old CustomerType: " & Val(rstTemp("CustomerType").ToString), CustomerType, "New CustomerType: " & CustomerType, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
@@ -1196,7 +1196,7 @@ Partial Public Class bStatistics
                             rstTemp("CatType") = CatType.Trim
                         ' Only the events table has a Type column here. cNotesEventsTable
                         ' shares Description above but gets no Type.
-                        Case spStatictics.cEventsTable
+                        Case iEnumClass.spStatictics.cEventsTable
                             If Val(rstTemp("Type").ToString) <> Type Then
                                 objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Type", Val(rstTemp("Type").ToString), "Old Type : " & Val(rstTemp("Type").ToString), Type, "New Type : " & Type, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
@@ -1204,7 +1204,7 @@ Partial Public Class bStatistics
                     End Select
                     ' Sector and industry-type tables have no Case above. This check sits
                     ' outside the Select so that they still get RiskScore and RiskType.
-                    If StatCode = spStatictics.cSector Or StatCode = spStatictics.cIndustryType Then
+                    If StatCode = iEnumClass.spStatictics.cSector Or StatCode = iEnumClass.spStatictics.cIndustryType Then
                         If AllowHis Then
                             If Val(rstTemp("RiskScore").ToString) <> RiskScore Then
                                 objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "RiskScore", Val(rstTemp("RiskScore").ToString), "Old RiskScore: " & Val(rstTemp("RiskScore").ToString), RiskScore, "New RiskScore: " & RiskScore, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)

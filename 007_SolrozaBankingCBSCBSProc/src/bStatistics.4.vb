@@ -7,7 +7,7 @@ Partial Public Class bStatistics
     ''' Forwards to the data layer for the given statistic code and order. An empty criteria string
     ''' is the default and is passed on unchanged.
     ''' </summary>
-    Public Function GetList(ByVal Order As EnumClass.myListOptions, ByVal StatCode As EnumClass.spStatictics, Optional ByVal criteria As String = "") As DataTable
+    Public Function GetList(ByVal Order As EnumClass.myListOptions, ByVal StatCode As iEnumClass.spStatictics, Optional ByVal criteria As String = "") As DataTable
         Dim dstatNew As CBSData.dStatistics
         Dim rs As New DataTable
         Try
@@ -26,7 +26,7 @@ Partial Public Class bStatistics
     ''' FillProperties. Returns False when the lookup gives Nothing or no rows, and the properties
     ''' then keep their previous values. The dt argument is not used here.
     ''' </summary>
-    Public Function GetRecord(ByVal StatCode As EnumClass.spStatictics, ByVal Code As Short, Optional ByVal dt As DataTable = Nothing, Optional ByVal langId As String = "") As Boolean
+    Public Function GetRecord(ByVal StatCode As iEnumClass.spStatictics, ByVal Code As Short, Optional ByVal dt As DataTable = Nothing, Optional ByVal langId As String = "") As Boolean
         Dim newdStat As CBSData.dStatistics
         Try
 
@@ -51,7 +51,7 @@ Partial Public Class bStatistics
     ''' Saves the current properties through rsMain. Properties are read back after the save, so
     ''' they reflect whatever rsMain holds once the data layer returns.
     ''' </summary>
-    Public Function InsertUpdateRecord(ByVal StatCode As EnumClass.spStatictics, ByRef UpdateMode As EnumClass.DataUpdateEnum, ByVal PEnUs As Integer) As Boolean
+    Public Function InsertUpdateRecord(ByVal StatCode As iEnumClass.spStatictics, ByRef UpdateMode As EnumClass.DataUpdateEnum, ByVal PEnUs As Integer) As Boolean
         Dim NewdStat As New CBSData.dStatistics
         Dim result As Boolean
         Try
@@ -59,10 +59,10 @@ Partial Public Class bStatistics
             NewdStat = New CBSData.dStatistics
             ' The blank table is replaced on the next step, because every Add reloads rsMain
             ' through GetRecord.
-            If UpdateMode = EnumClass.DataUpdateEnum.Add AndAlso rsMain Is Nothing Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert AndAlso rsMain Is Nothing Then
                 rsMain = New DataTable
             End If
-            If UpdateMode = EnumClass.DataUpdateEnum.Add Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' The lookup for code -99 refills rsMain before FillRs writes into it. Its True or
                 ' False result is ignored, so the save goes ahead either way.
                 GetRecord(StatCode, -99)
@@ -95,7 +95,7 @@ Partial Public Class bStatistics
     ''' <summary>
     ''' Passes False as the second argument. Errors are tagged "AutoNo", not with the method name.
     ''' </summary>
-    Public Function GetAutoNo(ByVal StatCode As EnumClass.spStatictics) As Integer
+    Public Function GetAutoNo(ByVal StatCode As iEnumClass.spStatictics) As Integer
 
         Dim dstat As CBSData.dStatistics
         Dim lerrno As Integer
@@ -114,7 +114,7 @@ Partial Public Class bStatistics
     ''' Same flow as GetRecord, but the lookup also passes plang. Errors are tagged "GetRecord", so
     ''' log entries from the two methods look alike.
     ''' </summary>
-    Public Function GetRecordLang(ByVal StatCode As EnumClass.spStatictics, ByVal Code As Short, ByRef plang As String) As Boolean
+    Public Function GetRecordLang(ByVal StatCode As iEnumClass.spStatictics, ByVal Code As Short, ByRef plang As String) As Boolean
         Dim newdStat As CBSData.dStatistics
         Try
             newdStat = New CBSData.dStatistics

@@ -643,13 +643,13 @@ Public Class bStopPayment
             ' mode the caller passed. UpdateMode is ByRef, so the caller sees the change.
             If IsStopReversal = Enums.EnumClass.StopReversalEnum.StopPayment _
                 And blnPass = False And blnReject = False Then
-                UpdateMode = Enums.EnumClass.DataUpdateEnum.EnumModeInsert
+                UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert
             End If
 
             stopAcno = Acno
             lgPages = Pages
 
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.EnumModeInsert _
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert _
             And IsStopReversal = Enums.EnumClass.StopReversalEnum.StopPayment Then
                 ' Book rows covering cheques ChequeNumber to ChequeNumber + Pages - 1, for example
                 ' 100 to 104 for 5 pages from 100. A range may span several books, and each book
@@ -698,7 +698,7 @@ Public Class bStopPayment
                         Next intCtr2
 
                         objBChequeBook.PaidInd = StrStr
-                        InsertUpdateRecord = objBChequeBook.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.EnumModeUpdate)
+                        InsertUpdateRecord = objBChequeBook.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update)
 
                         ' Leaves every earlier book in this loop as already updated and returns
                         ' False.
@@ -747,14 +747,14 @@ Public Class bStopPayment
                 ' ServiceTaxVouchInfo is filled only by IsValid. If it is empty, no log rows are
                 ' written.
                 If ServiceTaxVouchInfo <> "" Then
-                    Call ApplyServiceTaxLog(Enums.EnumClass.DataUpdateEnum.EnumModeInsert, mvarAcno, mvarBranchCode, trnWorkingDate, mvarAutoNo, mvarOperator, 0)
+                    Call ApplyServiceTaxLog(Enums.EnumClass.DataUpdateEnum.Insert, mvarAcno, mvarBranchCode, trnWorkingDate, mvarAutoNo, mvarOperator, 0)
                 End If
             End If
             rsLocChequeNos = Nothing
             objBChequeBook = Nothing
             objDChequeBook = Nothing
 
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.EnumModeUpdate _
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Update _
             And IsStopReversal = Enums.EnumClass.StopReversalEnum.StopPayment Then
                 If blnPass = True And blnReject = False Then
                     Authorised = CShort(Enums.EnumClass.CBSAuthorisationEnum.Authorised)
@@ -788,7 +788,7 @@ Public Class bStopPayment
                         Next intCtr2
 
                         objBChequeBook.PaidInd = StrStr
-                        InsertUpdateRecord = objBChequeBook.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.EnumModeUpdate)
+                        InsertUpdateRecord = objBChequeBook.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update)
                     End If
 
                     rsMain.Rows(0).Delete()
@@ -800,7 +800,7 @@ Public Class bStopPayment
 
             End If
 
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.EnumModeInsert _
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert _
              And IsStopReversal = Enums.EnumClass.StopReversalEnum.Reversal Then
 
                 ' GetRecordForReversal below overwrites every property from the stop record, so
@@ -873,7 +873,7 @@ Public Class bStopPayment
                     InsertUpdateRecord = objDStopPayment.InsertUpdateRecord(rsMain)
 
                     If ServiceTaxVouchInfo <> "" Then
-                        Call ApplyServiceTaxLog(Enums.EnumClass.DataUpdateEnum.EnumModeInsert, mvarAcno, mvarBranchCode, trnWorkingDate, mvarAutoNo, mvarOperator, 0)
+                        Call ApplyServiceTaxLog(Enums.EnumClass.DataUpdateEnum.Insert, mvarAcno, mvarBranchCode, trnWorkingDate, mvarAutoNo, mvarOperator, 0)
                     End If
 
                     ' An e-banking reversal is not passed by a supervisor, so the book leaves are
@@ -888,14 +888,14 @@ Public Class bStopPayment
                                 Mid(StrStr, intCtr1) = "0"
                             Next intCtr2
                             objBChequeBook.PaidInd = StrStr
-                            InsertUpdateRecord = objBChequeBook.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.EnumModeUpdate)
+                            InsertUpdateRecord = objBChequeBook.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update)
                         End If
                     End If
 
                 End If
             End If
 
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.EnumModeUpdate _
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Update _
                And IsStopReversal = Enums.EnumClass.StopReversalEnum.Reversal Then
 
                 ' Passing a reversal frees the leaves in the cheque book and then authorises the
@@ -913,7 +913,7 @@ Public Class bStopPayment
                             Mid(StrStr, intCtr1) = "0"
                         Next intCtr2
                         objBChequeBook.PaidInd = StrStr
-                        InsertUpdateRecord = objBChequeBook.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.EnumModeUpdate)
+                        InsertUpdateRecord = objBChequeBook.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update)
                         Authorised = CShort(Enums.EnumClass.CBSAuthorisationEnum.Authorised)
                         FillRs()
                         InsertUpdateRecord = objDStopPayment.InsertUpdateRecord(rsMain)
@@ -1315,7 +1315,7 @@ Public Class bStopPayment
                                 sngChgAmt = sngWaveAmt
                             End If
                             Me.Supervisor = Supervisor
-                            If InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.EnumModeUpdate) = True Then
+                            If InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update) = True Then
                                 If sngChgAmt > 0 Then
                                     Pass = GenerateChargesEntry(Enums.EnumCharges.ChargesEnum.StopPaymentCharges, Acno, BranchCode, Pages, sngChgAmt, Supervisor, TerminalNo, sngActChgAmt)
                                 End If
@@ -1339,7 +1339,7 @@ Public Class bStopPayment
                         blnPass = True
                         If IsValid() = True Then
                             Me.ReversalSupervisor = Supervisor
-                            If InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.EnumModeUpdate) = True Then
+                            If InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update) = True Then
                                 ' For a reversal, the waiver is applied after the record is saved,
                                 ' but with the same rule as for a stop.
                                 If sngWaveAmt > 0 Then
@@ -1379,14 +1379,14 @@ Public Class bStopPayment
                     ' The flag makes InsertUpdateRecord take its reject branch, and IsValid is not
                     ' run for a reject.
                     blnReject = True
-                    If InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.EnumModeUpdate) = True Then Reject = True
+                    If InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update) = True Then Reject = True
                 End If
             ElseIf IsStopReversal = Enums.EnumClass.StopReversalEnum.Reversal Then
                 Supervisor = Me.ReversalSupervisor
                 If GetRecordByAuto(BranchID, AutoNo) = True Then
                     Me.ReversalSupervisor = Supervisor
                     blnReject = True
-                    If InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.EnumModeUpdate) = True Then Reject = True
+                    If InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update) = True Then Reject = True
                 End If
             End If
 
@@ -1486,7 +1486,7 @@ Public Class bStopPayment
                         .OperatorID = lgOpr
                         .Supervisor = lgOpr
                         .TrnType = CInt(EnumClass.Modules.ChequeBook)
-                        tmpbool = .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.EnumModeInsert)
+                        tmpbool = .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert)
                     End With
 
                     If iChgType = Enums.EnumCharges.ChargesEnum.StopPaymentCharges Then
@@ -1502,7 +1502,7 @@ Public Class bStopPayment
 
                 With objBDailyTrn
                     .AcNo = dblAcNo
-                    .CrDr = CType(EnumClass.DrCrIndicators.Debit, EnumClass.TransactionNatureEnum)
+                    .CrDr = CType(EnumClass.CrDrEnum.Debit, EnumClass.TransactionNatureEnum)
                     .Amount = crChgAmt
 
                     .TrnType = CInt(EnumClass.Modules.ChequeBook)
@@ -1525,7 +1525,7 @@ Public Class bStopPayment
                     End If
                     .VoucherTakenFrom = EnumClass.ModuleTypesEnum.StopPaymentChargesNReversalCharges
                     .TrnProcessType = EnumClass.TransProcessEnum.ProcessByAutoRun
-                    tmpbool = .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.EnumModeInsert)
+                    tmpbool = .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert)
                     VoucherGenMsg = String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg1406"), dblAcNo, .TrnAuto) & (vbCrLf)
                     lgDrNewTranNo = .TrnAuto
 
@@ -1534,7 +1534,7 @@ Public Class bStopPayment
                     ' to the debit's number.
                     .TrnAuto = 0
                     .AcNo = ChgIncomeAcno
-                    .CrDr = CType(EnumClass.DrCrIndicators.Credit, EnumClass.TransactionNatureEnum)
+                    .CrDr = CType(EnumClass.CrDrEnum.Credit, EnumClass.TransactionNatureEnum)
                     .AuthorisationTime = Now
                     If iChgType = Enums.EnumCharges.ChargesEnum.StopPaymentCharges Then
                         .Particulars = "Stop-Pay Charges,Against Acno:" & dblAcNo & ",Against Trans#:" & lgDrNewTranNo
@@ -1542,7 +1542,7 @@ Public Class bStopPayment
                         .Particulars = "Reversal Charges,Against Acno:" & dblAcNo & ",Against Trans#:" & lgDrNewTranNo
                     End If
                     .TrnProcessType = EnumClass.TransProcessEnum.ProcessByAutoRun
-                    tmpbool = .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.EnumModeInsert)
+                    tmpbool = .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert)
                     'insert sno in income lekage.
 
                     If iChgType = Enums.EnumCharges.ChargesEnum.StopPaymentCharges Then
@@ -1690,7 +1690,7 @@ Public Class bStopPayment
                     .TerminalID = CShort(pTerminalId)
                     .OprRunDate = Now
                     .OprUserId = pUserId
-                    .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.EnumModeInsert)
+                    .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert)
                 End With
             Next
 

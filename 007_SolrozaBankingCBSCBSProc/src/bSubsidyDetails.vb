@@ -748,7 +748,7 @@ Public Class bSubsidyDetails
 
             daSubsidyDetails = New dSubsidyDetails
 
-            If UpdateMode = EnumClass.DataUpdateEnum.NewMode Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 If Me.rsMain Is Nothing Then
                     Me.rsMain = New DataTable
                 End If
@@ -757,7 +757,7 @@ Public Class bSubsidyDetails
             ' 0. The table created just above is therefore discarded, and the new row takes
             ' that table's columns, which FillRs then fills. If rsMain is left as Nothing
             ' here, NewRow throws.
-            If UpdateMode = EnumClass.DataUpdateEnum.NewMode Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 GetRecord(0)
                 ds = Me.rsMain.NewRow
                 Me.rsMain.Rows.Add(ds)
@@ -870,7 +870,7 @@ Public Class bSubsidyDetails
         Try
             Result = False
             If Me.GetRecord(pAcno) Then
-                If pntPassReject = EnumClass.TransactionPassRejectEnum.PassTra Then
+                If pntPassReject = EnumClass.TransactionPassRejectEnum.Pass Then
                     Me.InspSpr = pSup
                     ' InspSpr is set before the check so that the comparison uses the incoming
                     ' authoriser. When the two match, nothing is saved and Result stays False.
@@ -879,18 +879,18 @@ Public Class bSubsidyDetails
                     Else
                         Me.InspAuthorised = 1
 
-                        If Me.InsertUpdateRecord(EnumClass.DataUpdateEnum.ModifyMode) Then
+                        If Me.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update) Then
                             Result = True
                         End If
 
                     End If
-                ElseIf pntPassReject = EnumClass.TransactionPassRejectEnum.rejectTra Then
+                ElseIf pntPassReject = EnumClass.TransactionPassRejectEnum.Reject Then
                     ' A rejection is not compared with the entry operator. The code stores 9
                     ' for a rejected inspection and 1 for a passed one.
                     Me.InspSpr = pSup
                     Me.InspAuthorised = 9
 
-                    If Me.InsertUpdateRecord(EnumClass.DataUpdateEnum.ModifyMode) Then
+                    If Me.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update) Then
                         Result = True
                     End If
                 End If
@@ -917,7 +917,7 @@ Public Class bSubsidyDetails
         Try
             Result = False
             If Me.GetRecord(pAcno) Then
-                If pntPassReject = EnumClass.TransactionPassRejectEnum.PassTra Then
+                If pntPassReject = EnumClass.TransactionPassRejectEnum.Pass Then
                     Me.FFSupervisor = pSup
                     ' FFSupervisor is set before the check so that the comparison uses the
                     ' incoming authoriser. When the two match, nothing is saved, Result stays
@@ -949,22 +949,22 @@ Public Class bSubsidyDetails
                             Else
                                 PBR.SubsidyAmount = PBR.SubsidyAmount - Me.ForFeightAmount
                             End If
-                            PBR.InsertUpdateRecord(EnumClass.DataUpdateEnum.ModifyMode)
+                            PBR.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                         End If
 
-                        If Me.InsertUpdateRecord(EnumClass.DataUpdateEnum.ModifyMode) Then
+                        If Me.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update) Then
                             Result = True
                         End If
 
                     End If
-                ElseIf pntPassReject = EnumClass.TransactionPassRejectEnum.rejectTra Then
+                ElseIf pntPassReject = EnumClass.TransactionPassRejectEnum.Reject Then
                     ' As with a pass, the authorising node is stored on a rejection. The
                     ' amounts and Status are left untouched.
                     Me.FFSupervisor = pSup
                     Me.FFAuthorised = 9
                     Me.FFAuthoNode = pAuthonode
 
-                    If Me.InsertUpdateRecord(EnumClass.DataUpdateEnum.ModifyMode) Then
+                    If Me.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update) Then
                         Result = True
                     End If
                 End If

@@ -271,13 +271,13 @@ Public Class bSubsidyRecDetails
 
             objData = New dsubsidyRecDetails()
 
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.enuInsert Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 If rsMain Is Nothing Then
                     rsMain = New DataTable
                 End If
             End If
 
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.enuInsert Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' A zero key replaces rsMain with the data layer's table. The new row is then
                 ' added to that table, so FillRs sets its columns by name.
                 GetRecord(0, 0, 0, Nothing)

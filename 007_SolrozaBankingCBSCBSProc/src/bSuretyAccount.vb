@@ -118,7 +118,7 @@ Public Class bSuretyAccount
             obj = New dSuretyAccount
 
             'if recordset is nothing then call get record
-            If (rsMain Is Nothing) Or (UpdateMode = EnumClass.DataUpdateEnum.NewRow) Then
+            If (rsMain Is Nothing) Or (UpdateMode = EnumClass.DataUpdateEnum.Insert) Then
                 ' then set the recordset to a row added to the table.
                 GetRecord(mvarBranchCode, 0)
                 dr = rsMain.NewRow

@@ -239,7 +239,7 @@ Public Class bSuretyAccountColl
                                 objSuretyAcCtr.Acno = .Item(intCount).Acno
                                 objSuretyAcCtr.SuretyCode = .Item(intCount).SuretyCode
                                 objSuretyAcCtr.Status = .Item(intCount).Status
-                                objSuretyAcCtr.InsertUpdateRecord(DataUpdateEnum.mtUpdate)
+                                objSuretyAcCtr.InsertUpdateRecord(DataUpdateEnum.Update)
 
                                 If RecordChanges Then
                                     ' If any changes than add to history
@@ -273,7 +273,7 @@ Public Class bSuretyAccountColl
                         ' New rows are always stored with status 0, whatever the item's own status
                         ' is.
                         objSuretyAcCtr.Status = 0
-                        objSuretyAcCtr.InsertUpdateRecord(DataUpdateEnum.mtInsert)
+                        objSuretyAcCtr.InsertUpdateRecord(DataUpdateEnum.Insert)
 
                         If RecordChanges Then
                             objhistory.AddChanges(.Item(intCount).BranchCode, lngTranCode, "SuretyAccount", "Status", "New Record", "New Record", "New Record", Left("New Record, Surety Code:" & .Item(intCount).SuretyCode & " " & strAccountName, 200), .Item(intCount).Acno, 0, FetchWorkingDate(.Item(intCount).BranchCode), lngUserID, 0, 0, 0, System.DBNull.Value, objSuretyAcCtr.Auto_Renamed, 0, AccountOpeningProcessEnum.cfNone, Nothing)

@@ -390,7 +390,7 @@ Public Class bSuretyMaster
             mdata = New dSuretyMaster
             ' The Add path, and any save before a load, appends a new row. An Update with a loaded
             ' record edits row 0 in place.
-            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Add Then
+            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' This call makes sure rsMain holds a table with the record's columns before
                 ' NewRow is called. If Auto_Renamed matches a stored record, FillProperties runs
                 ' first and replaces the properties with that record's values.

@@ -218,7 +218,7 @@ Public Class bSuspiciousCustomer
 
             ' New mode reloads rsMain for autoid 0 and adds a blank row, because FillRs needs
             ' a row to write into.
-            If rsMain Is Nothing OrElse UpdateMode = Enums.EnumClass.DataUpdateEnum.NewDataMode Then
+            If rsMain Is Nothing OrElse UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord(0)
                 'Add new row..
@@ -282,7 +282,7 @@ Public Class bSuspiciousCustomer
                 PassRejectForEntry = False
                 ' PassNo applies the marking. markind 1 sets IsSuspicious to 1, and markind 2
                 ' clears it. Any other markind leaves both flags as they were.
-                If intPassReject = Enums.EnumClass.TransactionPassRejectEnum.PassNo Then
+                If intPassReject = Enums.EnumClass.TransactionPassRejectEnum.Pass Then
 
                     blnPass = True
                     If rstrTemp.Rows.Count > 0 Then
@@ -307,8 +307,8 @@ Public Class bSuspiciousCustomer
                     ' This overwrites the customer save result, so the return value reflects
                     ' only the marking record save. The marking record is saved even when no
                     ' customer row was found.
-                    PassRejectForEntry = Me.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.EditDataMode)
-                ElseIf intPassReject = Enums.EnumClass.TransactionPassRejectEnum.PassYes Then
+                    PassRejectForEntry = Me.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update)
+                ElseIf intPassReject = Enums.EnumClass.TransactionPassRejectEnum.Reject Then
 
                     blnReject = True
                     Status = 9
@@ -325,7 +325,7 @@ Public Class bSuspiciousCustomer
                         PassRejectForEntry = cust.InsertUpdateRecord(rstrTemp)
 
                     End If
-                    PassRejectForEntry = Me.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.EditDataMode)
+                    PassRejectForEntry = Me.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update)
                 End If
             End If
         Catch exp As Exception

@@ -352,7 +352,7 @@ Public Class bTBACBSBalance
 
             ' Insert mode loads the table shape through GetRecord(0) and adds a new row before
             ' FillRs writes the fields.
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.InsertData Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 Dim DR As DataRow
 
                 GetRecord(0)

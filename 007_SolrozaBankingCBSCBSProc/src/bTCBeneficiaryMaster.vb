@@ -476,7 +476,7 @@ Partial Public Class bTCBeneficiaryMaster
             objData = New dTCBeneficiaryMaster
 
             ' A new row is also started when nothing has been loaded yet, whatever the mode.
-            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Create Then
+            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' Fetches the table for code -1 so that the new row gets the table's columns.
                 ' Because a miss does not call FillProperties, the values the caller set are kept
                 ' for FillRS. This relies on -1 matching no record. Otherwise FillProperties would

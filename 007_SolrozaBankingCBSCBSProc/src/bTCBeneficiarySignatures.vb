@@ -239,7 +239,7 @@ Public Class bTCBeneficiarySignatures
         Dim l_row As DataRow
         Try
             l_dTCDepSign = New Solroza.Banking.CBS.CBSData.dTCBeneficiarySignatures
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.enuInsert Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 ' Looks up AutoNo -1 to get a table with the record's columns. The added row
                 ' becomes row 0 only if this lookup returns no rows. If it did find a row,
                 ' FillProperties would overwrite the fields before FillRS runs.

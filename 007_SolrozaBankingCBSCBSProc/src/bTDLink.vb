@@ -326,14 +326,14 @@ Public Class bTDLink
             lData = New Solroza.Banking.CBS.CBSData.dTDLink
             ' Reloads the table for Acno so a new row can be made with the table's columns. This
             ' also covers an update called before any GetRecord.
-            If UpdateMode = DataUpdateEnum.cbsInsert Or rsMain Is Nothing Then
+            If UpdateMode = DataUpdateEnum.Insert Or rsMain Is Nothing Then
                 GetRecord(Acno)
                 dr = rsMain.NewRow()
                 rsMain.Rows.Add(dr)
             End If
             ' An update on an account with no stored row still needs a row 0 for FillRs to write
             ' into.
-            If rsMain.Rows.Count = 0 And UpdateMode = DataUpdateEnum.cbsUpdate Then
+            If rsMain.Rows.Count = 0 And UpdateMode = DataUpdateEnum.Update Then
                 dr = rsMain.NewRow()
                 rsMain.Rows.Add(dr)
             End If
@@ -379,7 +379,7 @@ Public Class bTDLink
             With lChangeHistory
                 ' On update only TDLinkAccount, MinimunPeriod, BalanceOver and AutoRenewal are
                 ' compared. Changes to other fields leave no history.
-                If UpdateMd = DataUpdateEnum.cbsUpdate Then
+                If UpdateMd = DataUpdateEnum.Update Then
                     ' Val(x & "") turns a null column into 0, so a change from null to 0 is not
                     ' logged.
                     If Val(rsMain.Rows(0).Item("TDLinkAccount") & "") <> TDLinkAccount Then
@@ -407,7 +407,7 @@ Public Class bTDLink
                         AutoRenewal, "New AutoRenewal Value:" & AutoRenewal, Acno, 0, wrkDate, CorrectionOpr, _
                         0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.TDLink, Nothing)
                     End If
-                ElseIf (UpdateMd = DataUpdateEnum.cbsInsert) Then
+                ElseIf (UpdateMd = DataUpdateEnum.Insert) Then
                     ' An insert logs one entry with old value "New Record". ReverseTDLinkDetails
                     ' looks for this marker and deletes the row instead of restoring a value.
                     .AddChanges(BranchCode, lTran, "TDLink", "TDLinkAccount", _

@@ -377,13 +377,13 @@ Public Class bTDODCControl
         Try
             objData = New dTDODCCOntrol
 
-            If UpdateMode = DataUpdateEnum.giDataModeInsert Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 If rsMain Is Nothing Then
                     rsMain = New DataTable()
                 End If
             End If
 
-            If UpdateMode = DataUpdateEnum.giDataModeInsert Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' Loads rsMain with the table's columns so that NewRow below has the right schema.
                 ' FillRs writes only Rows(0), so the appended row is the one written only when
                 ' this lookup returns no rows.
@@ -400,7 +400,7 @@ Public Class bTDODCControl
             ' Change history must be taken before FillRs. It compares the properties with the
             ' values still held in Rows(0), and once FillRs has copied the properties into the row
             ' every comparison would match and nothing would be logged.
-            If UpdateMode = DataUpdateEnum.giDataModeUpdate Then
+            If UpdateMode = DataUpdateEnum.Update Then
                 RecordChanges(UpdateMode, Userid)
             End If
 
@@ -440,7 +440,7 @@ Public Class bTDODCControl
 
             ' On insert this returns True at once without writing history. InsertUpdateRecord
             ' calls this only in update mode, so the branch is not reached from there.
-            If UpdateMode = DataUpdateEnum.giDataModeInsert Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 bFieldsUpdated = True
                 Return bFieldsUpdated
             End If

@@ -572,7 +572,7 @@ Public Class bTDSCorrectionQueue
             ' A new row is added when rsMain was never loaded or the caller asks for mdAddNew.
             ' With any other mode, FillRs overwrites the row last loaded by GetRecord or
             ' GetRecordByTDSAuto. Both sides of this Or are always evaluated.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.mdAddNew Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 ' GetRecord(0) replaces rsMain only to get a table with the right columns. FillRs
                 ' writes to Rows(0), so the row added below is the one filled only when this table
                 ' comes back with no rows.

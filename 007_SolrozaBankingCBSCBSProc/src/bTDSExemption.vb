@@ -292,7 +292,7 @@ Public Class bTDSExemption
 
             End If
 
-            If UpdateMode = DataUpdateEnum.daAddnew Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 If Not IsValidForSave() Then Return False
                 ' Loads rsMain so that NewRow below has the table's columns.
                 GetRecord(0)
@@ -330,7 +330,7 @@ Public Class bTDSExemption
 
                 If pntPassReject = TransactionPassRejectEnum.Pass Then
                     Status = LoanAppSanctionStatus.ApplSanctioned
-                    If InsertUpdateRecord(DataUpdateEnum.daEdit) Then
+                    If InsertUpdateRecord(DataUpdateEnum.Update) Then
                         ' The tax code is changed only after the declaration has been saved as
                         ' sanctioned. The IsFifteenHRec value is passed on as the new code. A zero
                         ' value or a missing customer leaves the code as it is.
@@ -345,7 +345,7 @@ Public Class bTDSExemption
                     ' Marking the row ApplInactive is what lets IsValidForExemption accept a fresh
                     ' declaration for this customer later.
                     Status = LoanAppSanctionStatus.ApplInactive
-                    If InsertUpdateRecord(DataUpdateEnum.daEdit) Then
+                    If InsertUpdateRecord(DataUpdateEnum.Update) Then
                         PassReject = True
                     End If
                 End If

@@ -1155,7 +1155,7 @@ Public Class bTDSMaster
                                 rsTemp.Rows(0).Item("TDSMaturityAmount") = .TDSMaturityAmount
                                 .Authorised = 1
                                 .Supervisor = pSpr
-                                .InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                                .InsertUpdateRecord(DataUpdateEnum.Update)
 
                                 ' Ledger postings and deposit-master totals change only when
                                 ' Accounting is 1; otherwise only the master row and the
@@ -1340,7 +1340,7 @@ ProcExit:
                     .TDSReceived = .TDSReceived + Me.TDSAmount
                     .TdsMaturity = .TdsMaturity + Me.TDSMaturityAmount
                     .TDS = 1
-                    .InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                    .InsertUpdateRecord(DataUpdateEnum.Update)
                 End If
             End With
         Catch ex As Exception
@@ -1466,7 +1466,7 @@ ProcExit:
                     ' When IsValid is False nothing is inserted, and the credit leg below goes out
                     ' with scroll 0 and batch 0.
                     If .IsValid Then
-                        If .InsertUpdateRecord(DataUpdateEnum.InsertData) Then
+                        If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                             pAuto = .TrnAuto
                             DailyAuto = .TrnAuto
                             pScrollID = .ScrollID
@@ -1536,7 +1536,7 @@ ProcExit:
                 End If
 
                 .TrnProcessType = TransProcessEnum.AutoTransaction
-                If .InsertUpdateRecord(DataUpdateEnum.InsertData) Then
+                If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                     .SaveAll()
                     ' DailyAuto ends up holding the credit leg's TrnAuto, replacing the debit
                     ' leg's value set earlier. InsUpdPayToGov stores this value.
@@ -1645,7 +1645,7 @@ ProcExit:
                     End If
                     ' The closed-deposit statements run only after the deposit record update
                     ' succeeds. A failed update returns False before any voucher is written.
-                    If .InsertUpdateRecord(DataUpdateEnum.UpdateData) Then
+                    If .InsertUpdateRecord(DataUpdateEnum.Update) Then
                         If strSql.ToString = "" Then
                             GoTo DepWiseReversal
                         End If
@@ -1753,14 +1753,14 @@ DepWiseReversal:
                 .Authorised = 1
                 .TrnProcessType = TransProcessEnum.AutoTransaction '5
                 If .IsValid Then
-                    If .InsertUpdateRecord(DataUpdateEnum.InsertData) Then
+                    If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                         'INsert Entry for this A/c nO so that IT does not find it Tallying
                         If DepositWisePay Then
                             .AcNo = pMagneticAc
                             .DepositNumber = objRsDepMast.DepositNumber
                             .TrnType = 26
                             If .IsValid Then
-                                If Not .InsertUpdateRecord(DataUpdateEnum.InsertData) Then
+                                If Not .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource2, "Msg0191") & "|" & .ErrorStr
                                 End If
                             Else
@@ -1794,7 +1794,7 @@ DepWiseReversal:
                         .Authorised = 1
                         .TrnProcessType = TransProcessEnum.AutoTransaction  '5
                         If .IsValid Then
-                            If .InsertUpdateRecord(DataUpdateEnum.InsertData) Then
+                            If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
 
                             Else
                                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource2, "Msg0191") & "|" & .ErrorStr
@@ -1926,7 +1926,7 @@ ProcExit:
                     .TrnProcessType = TransProcessEnum.AutoTransaction '5
 
                     If .IsValid Then
-                        If .InsertUpdateRecord(DataUpdateEnum.InsertData) Then
+                        If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                             ' The first leg's ScrollID is handed to the credit leg so both share
                             ' one scroll.
                             auto = .ScrollID
@@ -1981,7 +1981,7 @@ ProcExit:
                     .DenominationFlag = 1
                     .TrnProcessType = TransProcessEnum.AutoTransaction '5
                     If .IsValid Then
-                        If .InsertUpdateRecord(DataUpdateEnum.InsertData) Then
+                        If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                             auto = .ScrollID
                         Else
                             blnPostSuccess = False
@@ -1996,7 +1996,7 @@ ProcExit:
                         .DepositNumber = pDepositNo
                         .TrnType = 26
                         If .IsValid Then
-                            If .InsertUpdateRecord(DataUpdateEnum.InsertData) Then
+                            If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                 auto = .ScrollID
                             Else
                                 blnPostSuccess = False
@@ -2060,7 +2060,7 @@ ProcExit:
                 .TDSAmount = Me.TDSAmount
                 .TDSMaturityAmount = Me.TDSMaturityAmount
                 .TDSOrgAutoNo = Me.Auto_Renamed
-                .InsertUpdateRecord(DataUpdateEnum.InsertData)
+                .InsertUpdateRecord(DataUpdateEnum.Insert)
             End With
         Catch ex As Exception
             Throw VSTLError(ex, pModule, g_modName)
@@ -2188,7 +2188,7 @@ ProcExit:
                     .TrnProcessType = TransProcessEnum.AutoTransaction '5
 
                     If .IsValid Then
-                        If .InsertUpdateRecord(DataUpdateEnum.InsertData) Then
+                        If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                             auto = .ScrollID
                         Else
                             blnPostSuccess = False
@@ -2229,7 +2229,7 @@ ProcExit:
                     .TrnProcessType = TransProcessEnum.AutoTransaction '5
 
                     If .IsValid Then
-                        If .InsertUpdateRecord(DataUpdateEnum.InsertData) Then
+                        If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                             auto = .ScrollID
                         Else
                             blnPostSuccess = False
@@ -2264,7 +2264,7 @@ ProcExit:
                     .TDSReceived = .TDSReceived + pTDSDiffAmt
                     .TdsMaturity = .TdsMaturity + pTDSMatDiffAmt
                     .TDS = 1
-                    .InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                    .InsertUpdateRecord(DataUpdateEnum.Update)
                 End If
             End With
         Catch ex As Exception

@@ -415,7 +415,7 @@ Partial Public Class bTDSRatePattern
 
                 ' rsMain still holds the row loaded above, so this saves over that record instead
                 ' of adding a new one.
-                If InsertUpdateRecord(DataUpdateEnum.Updating) = True Then
+                If InsertUpdateRecord(DataUpdateEnum.Update) = True Then
                     PassReject = True
                 End If
             End If

@@ -253,7 +253,7 @@ Public Class bTODEntryParameter
             If rsMain Is Nothing Then GetRecord(AcType)
             ' A new record gets an empty appended row and no change history. Only the update
             ' path compares and records old values.
-            If UpdateMode = EnumClass.DataUpdateEnum.Adding Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 rsMain.Rows.Add(rsMain.NewRow)
             Else
                 'changes in record start here

@@ -143,7 +143,7 @@ Public Class bTppMutualFundTrn
 			rsTemp = New Solroza.Banking.CBS.CBSData.dTPPMutualFundTrn
 			' A new row needs rsMain's columns. The lookup with 0 and Nothing loads that table,
 			' and a row built from it is added before FillRs fills it.
-			If rsMain Is Nothing Or UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.Add Then
+			If rsMain Is Nothing Or UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.Insert Then
 				GetRecordByDailyAuto(0, Nothing)
 				dr = rsMain.NewRow
 				rsMain.Rows.Add(dr)

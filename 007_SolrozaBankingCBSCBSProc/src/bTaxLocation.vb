@@ -121,12 +121,12 @@ public    Function InsertUpdateRecord(ByRef UpdateMode As DataUpdateEnum) As Boo
 
             ' On an empty table the added row becomes Rows(0), which is the only row FillRs
             ' writes.
-            If UpdateMode = DataUpdateEnum.enuInsertMode Then rsMain.Rows.Add(rsMain.NewRow)
+            If UpdateMode = DataUpdateEnum.Insert Then rsMain.Rows.Add(rsMain.NewRow)
 
             ' Must run before FillRs. RecordChanges compares the row's stored values with the new
             ' property values, and once FillRs copies the properties into the row there would be
             ' no difference left to record.
-            If UpdateMode = DataUpdateEnum.enuUpdateMode Then Call RecordChanges()
+            If UpdateMode = DataUpdateEnum.Update Then Call RecordChanges()
 
             FillRs()
 
@@ -137,7 +137,7 @@ public    Function InsertUpdateRecord(ByRef UpdateMode As DataUpdateEnum) As Boo
             FillProperties()
 
             'Changes
-            If UpdateMode = DataUpdateEnum.enuInsertMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' Only an insert writes a history entry here, and that entry is outside any batch.
                 ' Updates are logged in RecordChanges.
                 If CorrectedBranchCode = 0 Then CorrectedBranchCode = 9999

@@ -385,7 +385,7 @@ Public Class bTerminals
             ' If there are no columns, nothing has been loaded yet, so the save is handled as an
             ' insert even when the caller asked for an update. No change history is written on
             ' this path.
-            If rsMain.Columns.Count <= 0 Or UpdateMode = DataUpdateEnum.InsertMode Then
+            If rsMain.Columns.Count <= 0 Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord(Code)
                 ' FillRs always writes to Rows(0), so a row must exist before it runs. GetRecord

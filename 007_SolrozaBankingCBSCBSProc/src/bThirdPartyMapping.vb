@@ -111,14 +111,14 @@ Public Class bThirdPartyMapping
         Dim DB As New CBSData.dThirdPartyMapping
         Try
             DB = New CBSData.dThirdPartyMapping
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.AddNew Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 If rsMain Is Nothing Then
                     rsMain = New DataTable
                 End If
             End If
             ' In AddNew mode the table is reloaded for Auto 0 and a blank row appended, so FillRs
             ' has a row to write into when that lookup returns none.
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.AddNew Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 GetRecord(pAuto:=0)
                 Dim dr As DataRow = rsMain.NewRow()
                 rsMain.Rows.Add(dr)

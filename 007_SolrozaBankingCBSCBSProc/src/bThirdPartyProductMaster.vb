@@ -441,7 +441,7 @@ Public Class bThirdPartyProductMaster
             objData = New CBSData.dThirdPartyProductMaster
             ' Or evaluates both tests. That is harmless here because neither test dereferences
             ' rsMain.
-            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.InsertDataMode Then
+            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' GetRecord(0) is called here to give rsMain the table's columns. It must return
                 ' no rows. Otherwise FillProperties would overwrite the values the caller set, and
                 ' FillRs would write into that existing row instead of the one added next.

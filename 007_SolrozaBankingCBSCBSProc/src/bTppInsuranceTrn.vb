@@ -150,7 +150,7 @@ Public Class bTppInsuranceTrn
             ' In add mode, or when nothing has been loaded, a lookup with a zero key and no date
             ' supplies the table's columns, and a new row is appended. Update mode needs a row
             ' already loaded through one of the GetRecord methods.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.duAdd Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 GetRecordByDailyAuto(Nothing, Nothing)
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)

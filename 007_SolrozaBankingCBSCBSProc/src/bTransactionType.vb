@@ -130,12 +130,12 @@ Public Class bTransactionType
             CBSData = New CBSData.dTransactionType
             ' The stored row is fetched again so RecordChanges can compare it with the properties
             ' before FillRs overwrites it. Reversing these steps would log no changes.
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.mdUpdateRecord Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Update Then
                 CBSData = New CBSData.dTransactionType
                 rsMain = CBSData.GetRecord(Code)
                 Call RecordChanges()
             End If
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.mdNewRecord Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' The new row is built from the columns of rsMain, so rsMain must already hold a
                 ' table here.
                 dr = rsMain.NewRow

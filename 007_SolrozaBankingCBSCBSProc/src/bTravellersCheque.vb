@@ -286,7 +286,7 @@ Public Class bTravellersCheque
         Dim l_row As DataRow
         Try
             l_dTravellersCheque = New Solroza.Banking.CBS.CBSData.dTravellersCheque
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.enuInsert Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 ' Nothing for a Date parameter is Date.MinValue, so this looks up branch -1, 1
                 ' January of year 1 and number -1 to get a table with the record's columns. The
                 ' added row becomes row 0 only if nothing matches. A match would also overwrite

@@ -180,7 +180,7 @@ Public Class bTrnAdvanceDetails
 			End If
 			' Update mode adds no row, so it needs an earlier GetRecord that found one, because
 			' FillRs writes Rows(0).
-			If UpdateMode = DataUpdateEnum.InsertMode Then
+			If UpdateMode = DataUpdateEnum.Insert Then
 				Dim dRow As DataRow = rsMain.NewRow
 				rsMain.Rows.Add(dRow)
 			End If
@@ -383,7 +383,7 @@ Public Class bTrnAdvanceDetails
                 If (SilentIntRecDue <> 0) And (objAcMaster.InterestInd7 <> 0) Then
                     objAcMaster.InterestInd7 = SilentChargesBal
                 End If
-                objAcMaster.InsertUpdateRecord(DataUpdateEnum.UpdateMode)
+                objAcMaster.InsertUpdateRecord(DataUpdateEnum.Update)
             End If
 
             ' Interest posted here is moved out of the caller's principal recovery. Example: with
@@ -399,7 +399,7 @@ Public Class bTrnAdvanceDetails
                     rsLoan.DueInterest = rsLoan.DueInterest + tmpInt
                     rsLoan.RecInterest = rsLoan.RecInterest + tmpInt
                     objDaily.LoanRecPrinciple = objDaily.LoanRecPrinciple - (tmpInt + DueSilentCharges)
-                    rsLoan.InsertUpdateRecord(DataUpdateEnum.UpdateMode)
+                    rsLoan.InsertUpdateRecord(DataUpdateEnum.Update)
                 End If
             End If
 
@@ -444,7 +444,7 @@ Public Class bTrnAdvanceDetails
                     .Supervisor = mOperator
                     .Authorised = True
                     .EntryNode = mTerminalId
-                    .InsertUpdateRecord(DataUpdateEnum.InsertMode)
+                    .InsertUpdateRecord(DataUpdateEnum.Insert)
                 End With
                 bCrDr = TransactionNatureEnum.Credit
                 bTrnType = TrnTypes.Transfer
@@ -464,7 +464,7 @@ Public Class bTrnAdvanceDetails
                     .AuthorisationNode = mTerminalId
                     .TrnProcessType = TransProcessEnum.Silent
                     If objActypeBr.CreatePartyVoucher Then
-                        objTrn.InsertUpdateRecord(DataUpdateEnum.InsertMode)
+                        objTrn.InsertUpdateRecord(DataUpdateEnum.Insert)
                     Else
                         With objDaily
                             ' When the part equals the whole caller amount, the caller's own entry
@@ -481,9 +481,9 @@ Public Class bTrnAdvanceDetails
                                 .Amount = .Amount - Amount
                                 .TrnProcessType = TransProcessEnum.Silent
                                 objTrn.Particulars = .AcNo & " " & Particulars
-                                objTrn.InsertUpdateRecord(DataUpdateEnum.InsertMode)
+                                objTrn.InsertUpdateRecord(DataUpdateEnum.Insert)
                             End If
-                            .InsertUpdateRecord(DataUpdateEnum.InsertMode)
+                            .InsertUpdateRecord(DataUpdateEnum.Insert)
                         End With
                     End If
                 End With
@@ -499,7 +499,7 @@ Public Class bTrnAdvanceDetails
                         .AuthorisationNode = mTerminalId
                         .Authorised = True
                         .TrnProcessType = TransProcessEnum.Silent
-                        .InsertUpdateRecord(DataUpdateEnum.InsertMode)
+                        .InsertUpdateRecord(DataUpdateEnum.Insert)
                     End With
                 End If
             Else

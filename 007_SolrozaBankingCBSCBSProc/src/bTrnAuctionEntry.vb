@@ -359,7 +359,7 @@ Public Class bTrnAuctionEntry
 			' layout. Because GetRecord leaves the properties untouched when nothing comes
 			' back, values the caller set beforehand are kept. FillRs writes only row 0, so
 			' the added row takes those values only when this lookup returns no rows.
-			If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.duInsertUpdate Then
+			If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.InsertUpdate Then
 				GetRecord(0, "", 0)
 				dr = rsMain.NewRow
 				rsMain.Rows.Add(dr)
@@ -504,7 +504,7 @@ Public Class bTrnAuctionEntry
 				' apart.
 				IsAuthorised = 1
 				Status = 0
-				If InsertUpdateRecord(EnumClass.DataUpdateEnum.duUpdate) Then
+				If InsertUpdateRecord(EnumClass.DataUpdateEnum.Update) Then
 					Pass = True
 				Else
 					strError = GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0147") & "|"
@@ -533,7 +533,7 @@ Public Class bTrnAuctionEntry
 				End If
 				IsAuthorised = 1
 				Status = 9
-				If InsertUpdateRecord(EnumClass.DataUpdateEnum.duUpdate) Then
+				If InsertUpdateRecord(EnumClass.DataUpdateEnum.Update) Then
 					Reject = True
 				Else
 					strError = GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0148") & "|"

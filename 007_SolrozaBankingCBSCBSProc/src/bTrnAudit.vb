@@ -382,7 +382,7 @@ Public Class bTrnAudit : Inherits BusinessCommon
                 Call GetRecord(0, 0)
             End If
             ' Any mode other than enuAdd adds no row and writes over the existing row 0.
-            If UpdateMode = EnumClass.DataUpdateEnum.enuAdd Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)
             End If

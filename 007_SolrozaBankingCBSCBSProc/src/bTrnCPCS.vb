@@ -214,7 +214,7 @@ Public Class bTrnCPCS
 		
 		Try
 			If IsNothing(rsMain) = True Then rsMain = New DataTable
-			If UpdateMode = DataUpdateEnum.enuAppend Then
+			If UpdateMode = DataUpdateEnum.Insert Then
 				GetRecord(0L)
 				rsMain.Rows.Add(rsMain.NewRow)
 			End If

@@ -308,7 +308,7 @@ Public Class bTrnCashDetails
             ' touch rsMain. In add mode, or when nothing has been loaded, the table is fetched
             ' again for the current key so the new row gets its columns. The Boolean returned by
             ' GetRecord is not checked.
-            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.AddMode Then
+            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' TrnDate is an Object converted to Date at run time, so it must hold a date here.
                 ' DBNull would make the conversion throw.
                 GetRecord(BranchCode, TrnDate, Auto_Renamed)

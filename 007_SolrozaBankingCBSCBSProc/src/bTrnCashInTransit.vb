@@ -471,7 +471,7 @@ Public Class bTrnCashInTransit
 
             ' Or evaluates both sides. That is harmless here because neither side has side
             ' effects.
-            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.AddMode Then
+            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' GetRecord replaces the DataTable just created with the one the data layer
                 ' returns, and that supplies the column names FillRs writes to. This relies on no
@@ -480,7 +480,7 @@ Public Class bTrnCashInTransit
                 GetRecord(0, mvarTrnDate, 0)
             End If
 
-            If UpdateMode = EnumClass.DataUpdateEnum.AddMode Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' The new row is appended to the table loaded above. FillRs writes to row 0, so
                 ' this holds only while that lookup returns no rows.
                 dr = rsMain.NewRow()

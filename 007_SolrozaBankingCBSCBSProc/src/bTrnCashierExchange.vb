@@ -365,7 +365,7 @@ Partial Public Class bTrnCashierExchange
             ' GetRecord(0) replaces rsMain with the result of a lookup by AutoNo 0, and the new
             ' row is added to that table so it has the table's columns. If that lookup finds
             ' nothing, ErrorStr is left as "Record not found" even when the save then succeeds.
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.AddMode Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 GetRecord(0)
                 rsMain.Rows.Add(rsMain.NewRow())
             End If

@@ -394,7 +394,7 @@ Public Class bTrnClearingAscii
 
             ' With no table loaded, a call in update mode also appends a row and inserts. The load
             ' with serial 0 only supplies a table for this branch and batch to add the row to.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.NEW_RECORD Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 Call GetRecord(Me.BranchCode, Me.BatchID, 0)
                 dr = rsMain.NewRow()
                 rsMain.Rows.Add(dr)
@@ -499,9 +499,9 @@ Public Class bTrnClearingAscii
                     dr("Supervisor").Value = lgSpr
                     dr("Authorised").Value = 1
                     dr("AuthorisationNode").Value = lgAuthoNode
-                    If intPassRej = TransactionPassRejectEnum.MSG_REJECT Then
+                    If intPassRej = TransactionPassRejectEnum.Reject Then
                         dr("Status").Value = 9
-                    ElseIf intPassRej = TransactionPassRejectEnum.MSG_PASS Then
+                    ElseIf intPassRej = TransactionPassRejectEnum.Pass Then
                         ' Take it Directly Transaction
                         With MyClgTrn
                             .BranchCode = dr("BranchCode").Value
@@ -532,7 +532,7 @@ Public Class bTrnClearingAscii
                                 ' The result of each booking is overwritten by the next row and
                                 ' then by the batch save at the end. A failed booking does not
                                 ' stop the loop, and only the final save decides the return value.
-                                PassReject = .InsertUpdateRecord(DataUpdateEnum.NEW_RECORD)
+                                PassReject = .InsertUpdateRecord(DataUpdateEnum.Insert)
                                 If PassReject Then
                                     ' Raised once for each transaction booked, with its
                                     ' transaction number.

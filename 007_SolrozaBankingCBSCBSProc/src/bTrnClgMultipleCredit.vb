@@ -278,7 +278,7 @@ Public Class bTrnClgMultipleCredit
 		
 		Try
 			objData = New dTrnClgMultipleCredit
-            If (rsMain Is Nothing) Or UpdateMode = DataUpdateEnum.enuAppend Then
+            If (rsMain Is Nothing) Or UpdateMode = DataUpdateEnum.Insert Then
                 GetRecord(Auto_Renamed, TrnDate, BranchCode, 0)
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)

@@ -506,7 +506,7 @@ Partial Public Class bTrnCrossCurrency
                     rsMain = New DataTable
                 End If
 
-                If UpdateMode = Enums.EnumClass.DataUpdateEnum.dAdd Then
+                If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                     ' For a new record, rsMain is replaced by whatever the data layer returns for
                     ' branch 0, no date and auto number 0. The False result and the "Record not
                     ' found" ErrorStr that GetRecord sets here are ignored.

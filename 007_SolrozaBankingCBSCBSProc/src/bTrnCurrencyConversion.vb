@@ -527,13 +527,13 @@ Public Class bTrnCurrencyConversion
             ' with the record's column layout. The new row is added to it below. This depends on
             ' no record with Auto 0 existing, since a match would overwrite the properties set by
             ' the caller.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.iInsert Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord(0, mvarBranchCode)
             End If
             ' The new row must be added before FillRs, which writes into the first row of the
             ' table.
-            If UpdateMode = DataUpdateEnum.iInsert Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)
             End If

@@ -214,7 +214,7 @@ Partial Public Class bTrnFixedDeposit
                   ErrorStr = ErrorStr & CashierTrn.ErrorStr & "|"
                   Return False
                End If
-               If Not CashierTrn.InsertUpdateRecord(DataUpdateEnum.InsertDataMode, False, 0) Then
+               If Not CashierTrn.InsertUpdateRecord(DataUpdateEnum.Insert, False, 0) Then
                   ErrorStr = ErrorStr & CashierTrn.ErrorStr & "|"
                   Return False
                End If
@@ -230,7 +230,7 @@ Partial Public Class bTrnFixedDeposit
          objTrnFixedDeposit = New CBSData.dTrnFixedDeposit
          ' In insert mode the table is reloaded through GetRecord and a fresh row is added for
          ' FillRs to fill. The Boolean result of GetRecord is ignored here.
-         If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.InsertDataMode Then
+         If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
             GetRecord(BranchCode, TrnDate, Auto_Renamed)
             dr = rsMain.NewRow
             rsMain.Rows.Add(dr)
@@ -238,7 +238,7 @@ Partial Public Class bTrnFixedDeposit
          FillRs()
          blnRecordFound = objTrnFixedDeposit.InsertUpdateRecord(rsMain)
          If blnRecordFound Then
-            If UpdateMode = DataUpdateEnum.InsertDataMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                ' Option types not listed here leave ReasonStr empty, so their history text carries
                ' no reason.
                Select Case OptionType

@@ -32,8 +32,8 @@ Partial Public Class bTrnFixedDeposit
                 ' status is overwritten with 9 further down.
                 ExtensionAuthorised = AuthorisationStatusEnum.AuthorisationComplete
                 ExtensionSupervisor = pnSpr
-                If pntPassReject = TransactionPassRejectEnum.PassTransaction Then
-                    If InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord, TransactionPassRejectEnum.PassTransaction) Then
+                If pntPassReject = TransactionPassRejectEnum.Pass Then
+                    If InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord, TransactionPassRejectEnum.Pass) Then
                         UpdateChangeHistory(BranchCode, "TRNFIXEDDEPOSIT", Acno, _
                                             pnSpr, AuthorisationStatusEnum.AuthorisationComplete, AuthorisationNode, pnAuto, 0, Nothing)
 
@@ -54,12 +54,12 @@ Partial Public Class bTrnFixedDeposit
                         '=== End Receipt
 
                     End If
-                ElseIf pntPassReject = TransactionPassRejectEnum.RejectTransaction Then
+                ElseIf pntPassReject = TransactionPassRejectEnum.Reject Then
 
                     ' Status 9 records the rejection. The auto number goes in the other
                     ' change-history argument slot than on pass.
                     ExtensionAuthorised = 9
-                    If InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord, TransactionPassRejectEnum.PassTransaction) Then
+                    If InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord, TransactionPassRejectEnum.Pass) Then
                         UpdateChangeHistory(BranchCode, "TRNFIXEDDEPOSIT", Acno, pnSpr, AuthorisationStatusEnum.AuthorisationRejected, AuthorisationNode, 0, pnAuto, Nothing)
                         PassRejectExtension = True
                     End If
@@ -89,8 +89,8 @@ Partial Public Class bTrnFixedDeposit
                 ' fields, and queues no receipt.
                 Authorised = AuthorisationStatusEnum.AuthorisationComplete
                 Supervisor = pnSpr
-                If pntPassReject = TransactionPassRejectEnum.PassTransaction Then
-                    If InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord, TransactionPassRejectEnum.PassTransaction) Then
+                If pntPassReject = TransactionPassRejectEnum.Pass Then
+                    If InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord, TransactionPassRejectEnum.Pass) Then
                         UpdateChangeHistory(BranchCode, "TRNFIXEDDEPOSIT", Acno, _
                                             pnSpr, AuthorisationStatusEnum.AuthorisationComplete, AuthorisationNode, pnAuto, 0, Nothing)
 
@@ -99,9 +99,9 @@ Partial Public Class bTrnFixedDeposit
 
                         PassRejectAcNoChange = True
                     End If
-                ElseIf pntPassReject = TransactionPassRejectEnum.RejectTransaction Then
+                ElseIf pntPassReject = TransactionPassRejectEnum.Reject Then
                     Authorised = 9
-                    If InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord, TransactionPassRejectEnum.PassTransaction) Then
+                    If InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord, TransactionPassRejectEnum.Pass) Then
                         UpdateChangeHistory(BranchCode, "TRNFIXEDDEPOSIT", Acno, pnSpr, _
                         AuthorisationStatusEnum.AuthorisationRejected, AuthorisationNode, 0, pnAuto, Nothing)
                         PassRejectAcNoChange = True
@@ -133,8 +133,8 @@ Partial Public Class bTrnFixedDeposit
                 ' queues receipt type 5 instead of 3.
                 ExtensionAuthorised = AuthorisationStatusEnum.AuthorisationComplete
                 ExtensionSupervisor = pnSpr
-                If pntPassReject = TransactionPassRejectEnum.PassTransaction Then
-                    If InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord, TransactionPassRejectEnum.PassTransaction) Then
+                If pntPassReject = TransactionPassRejectEnum.Pass Then
+                    If InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord, TransactionPassRejectEnum.Pass) Then
                         UpdateChangeHistory(BranchCode, "TRNFIXEDDEPOSIT", Acno,
                                             pnSpr, AuthorisationStatusEnum.AuthorisationComplete, AuthorisationNode, pnAuto, 0, Nothing)
 
@@ -151,9 +151,9 @@ Partial Public Class bTrnFixedDeposit
                         End If
                         '=== End Receipt
                     End If
-                ElseIf pntPassReject = TransactionPassRejectEnum.RejectTransaction Then
+                ElseIf pntPassReject = TransactionPassRejectEnum.Reject Then
                     ExtensionAuthorised = 9
-                    If InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord, TransactionPassRejectEnum.PassTransaction) Then
+                    If InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord, TransactionPassRejectEnum.Pass) Then
                         UpdateChangeHistory(BranchCode, "TRNFIXEDDEPOSIT", Acno, pnSpr, AuthorisationStatusEnum.AuthorisationRejected, AuthorisationNode, 0, pnAuto, Nothing)
                         PassRejectDueDateChange = True
                     End If

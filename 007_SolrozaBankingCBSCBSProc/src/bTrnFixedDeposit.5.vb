@@ -32,7 +32,7 @@ Partial Public Class bTrnFixedDeposit
                 ConvAuthorised = 1
                 ConvSupervisor = pnSpr
                 If pntPassReject = Enums.EnumClass.TransactionPassRejectEnum.Pass Then
-                    If InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.UpdateTable, Enums.EnumClass.TransactionPassRejectEnum.Pass) Then
+                    If InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update, Enums.EnumClass.TransactionPassRejectEnum.Pass) Then
                         UpdateChangeHistory(BranchCode, "TRNFIXEDDEPOSIT", Me.Acno, pnSpr, Enums.EnumClass.ChangeHistoryEnum.Authorised, AuthorisationNode, pnAuto, 0, Nothing)
                         ' The old deposit is closed before DepositMaster is reloaded, so the
                         ' receipt number sent to the print queue is the one read after the close.
@@ -49,7 +49,7 @@ Partial Public Class bTrnFixedDeposit
                     ' A rejection is saved through the same update call as a pass. Only the 9 in
                     ' ConvAuthorised tells the two apart.
                     ConvAuthorised = 9
-                    If InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.UpdateTable, Enums.EnumClass.TransactionPassRejectEnum.Pass) Then
+                    If InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update, Enums.EnumClass.TransactionPassRejectEnum.Pass) Then
                         UpdateChangeHistory(BranchCode, "TRNFIXEDDEPOSIT", Me.Acno, pnSpr, Enums.EnumClass.ChangeHistoryEnum.Unauthorised, AuthorisationNode, pnAuto, 0, Nothing)
                         PassRejectConversion = True
                     End If
@@ -450,7 +450,7 @@ Partial Public Class bTrnFixedDeposit
                 Authorised = 1
                 Supervisor = pnSpr
                 If pntPassReject = Enums.EnumClass.TransactionPassRejectEnum.Pass Then
-                    If InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.UpdateTable, Enums.EnumClass.TransactionPassRejectEnum.Pass) Then 'Later change it to insertupdate
+                    If InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update, Enums.EnumClass.TransactionPassRejectEnum.Pass) Then 'Later change it to insertupdate
                         UpdateChangeHistory(BranchCode, "TRNFIXEDDEPOSIT", Me.Acno, pnSpr, Enums.EnumClass.ChangeHistoryEnum.Authorised, AuthorisationNode, pnAuto, 0, Nothing)
                         ' The deposit master is updated only after the reversal voucher posts. The
                         ' function still returns True once the authorisation update succeeds.
@@ -463,7 +463,7 @@ Partial Public Class bTrnFixedDeposit
                     End If
                 ElseIf pntPassReject = Enums.EnumClass.TransactionPassRejectEnum.Reject Then
                     Authorised = 9
-                    If InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.UpdateTable, Enums.EnumClass.TransactionPassRejectEnum.Pass) Then 'Later change it to insertupdate
+                    If InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update, Enums.EnumClass.TransactionPassRejectEnum.Pass) Then 'Later change it to insertupdate
                         UpdateChangeHistory(BranchCode, "TRNFIXEDDEPOSIT", Me.Acno, pnSpr, Enums.EnumClass.ChangeHistoryEnum.Unauthorised, AuthorisationNode, pnAuto, 0, Nothing)
                         PassRejectFdIntPaymentRev = True
                     End If
@@ -536,7 +536,7 @@ Partial Public Class bTrnFixedDeposit
                 .Authorised = 0
                 .SystemGenerated = 1
                 .DenominationFlag = 1
-                If .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.InsertTable) Then
+                If .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert) Then
                     mTrnAuto = .TrnAuto
                     ' This is reset before passing, so 0 means no new deposit number came back.
                     ' The function itself returns Nothing, so callers read the outcome from

@@ -444,8 +444,8 @@ Partial Public Class bTrnFixedDeposit
                 ' with them as well.
                 Authorised = 1
                 Supervisor = pnSpr
-                If pntPassReject = Enums.EnumClass.TransactionPassRejectEnum.Authorised Then
-                    If InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.AuthoriseData, pntPassReject) Then
+                If pntPassReject = Enums.EnumClass.TransactionPassRejectEnum.Pass Then
+                    If InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.AuthoriseRecord, pntPassReject) Then
                         ' Vouchers are posted and deposit details updated only after the
                         ' authorisation update succeeds. A failed update leaves both untouched.
                         PostVouchersForReversal()
@@ -456,11 +456,11 @@ Partial Public Class bTrnFixedDeposit
                         ' branch writes 0.
                         UpdateChangeHistory(BranchCode, "TRNFIXEDDEPOSIT", Acno, pnSpr, 1, AuthorisationNode, pnAuto, 0)
                     End If
-                ElseIf pntPassReject = Enums.EnumClass.TransactionPassRejectEnum.Rejected Then
+                ElseIf pntPassReject = Enums.EnumClass.TransactionPassRejectEnum.Reject Then
                     ' A rejection is stored as ConvAuthorised 9. The update call then uses the
                     ' Authorised mode, and no vouchers are posted.
                     ConvAuthorised = 9 'For Rejection.
-                    If InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.AuthoriseData, Enums.EnumClass.TransactionPassRejectEnum.Authorised) Then
+                    If InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.AuthoriseRecord, Enums.EnumClass.TransactionPassRejectEnum.Pass) Then
                         PassRejectRDInstReversal = True
                         'Change History 
                         UpdateChangeHistory(BranchCode, "TRNFIXEDDEPOSIT", Acno, pnSpr, 0, AuthorisationNode, pnAuto, 0)

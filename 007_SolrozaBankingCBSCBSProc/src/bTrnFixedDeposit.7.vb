@@ -68,7 +68,7 @@ Partial Public Class bTrnFixedDeposit
                 .DenominationFlag = 1
                 .TrnProcessType = 5
                 If .IsValid Then
-                    If .InsertUpdateRecord(DataUpdateEnum.InsertType) = False Then Exit Function
+                    If .InsertUpdateRecord(DataUpdateEnum.Insert) = False Then Exit Function
                     lScrollID = .ScrollID
                 End If
 
@@ -124,7 +124,7 @@ AAA:                .BranchCode = BranchCode
                 .ScrollID = lScrollID
                 .TrnProcessType = 5
                 If .IsValid Then
-                    If .InsertUpdateRecord(DataUpdateEnum.InsertType) = False Then Exit Function
+                    If .InsertUpdateRecord(DataUpdateEnum.Insert) = False Then Exit Function
                 End If
 
                 If .MySplTrnObj Is Nothing Then
@@ -156,7 +156,7 @@ AAA:                .BranchCode = BranchCode
                         & Chr(28) & CStr(TrnDate) & Chr(28) _
                         & CStr(DailyAuto)
                     End If
-                    .InsertUpdateRecord(DataUpdateEnum.InsertType)
+                    .InsertUpdateRecord(DataUpdateEnum.Insert)
                 End With
             End With
 
@@ -210,7 +210,7 @@ AAA:                .BranchCode = BranchCode
                     ' by zero.
                     If .InstallmentAmount <> 0 Then .PaidInstallment = CShort(.PaidInstallment + Int(TrnAmount / .InstallmentAmount))
 
-                    .InsertUpdateRecord(DataUpdateEnum.UpdateType)
+                    .InsertUpdateRecord(DataUpdateEnum.Update)
 
                 End If
 
@@ -227,7 +227,7 @@ AAA:                .BranchCode = BranchCode
 
                     If .InstallmentAmount <> 0 Then .PaidInstallment = CShort(.PaidInstallment - Int(TrnAmount / .InstallmentAmount))
 
-                    .InsertUpdateRecord(DataUpdateEnum.UpdateType)
+                    .InsertUpdateRecord(DataUpdateEnum.Update)
 
                 End If
 
@@ -261,7 +261,7 @@ AAA:                .BranchCode = BranchCode
                     .MaturityAmount = TrnAmount
 
                     ' Returns False when the deposit record is not found.
-                    UpdateDepositMasterForRateChange = .InsertUpdateRecord(DataUpdateEnum.UpdateType)
+                    UpdateDepositMasterForRateChange = .InsertUpdateRecord(DataUpdateEnum.Update)
                 End If
             End With
             Exit Function
@@ -306,7 +306,7 @@ AAA:                .BranchCode = BranchCode
                     ' date is then left unchanged.
                     If IsDate(mTempDate) Then .InstallmentPaidDate = mTempDate
 
-                    If .InsertUpdateRecord(DataUpdateEnum.UpdateType) Then
+                    If .InsertUpdateRecord(DataUpdateEnum.Update) Then
                         UpdateDepositDetailsOnReversal = True
                     Else
                         UpdateDepositDetailsOnReversal = False
@@ -350,7 +350,7 @@ AAA:                .BranchCode = BranchCode
                             End If
                         End If
                         ' The return value reflects the last update that ran.
-                        If .InsertUpdateRecord(DataUpdateEnum.UpdateType) Then
+                        If .InsertUpdateRecord(DataUpdateEnum.Update) Then
 
                             UpdateDepositDetailsOnReversal = True
 
@@ -385,7 +385,7 @@ AAA:                .BranchCode = BranchCode
                     ' update is saved before the target is read and is not undone here if the
                     ' target update fails.
                     .InterestPaid = .InterestPaid - TrnAmount
-                    If .InsertUpdateRecord(DataUpdateEnum.UpdateType) Then
+                    If .InsertUpdateRecord(DataUpdateEnum.Update) Then
                         UpdateDepMstForFDIntRev = True
                     Else
                         UpdateDepMstForFDIntRev = False
@@ -399,7 +399,7 @@ AAA:                .BranchCode = BranchCode
                     .InterestPaid = .InterestPaid + TrnAmount
                     ' When the target record exists, the result reflects only the target
                     ' update. Otherwise it reflects the source update.
-                    If .InsertUpdateRecord(DataUpdateEnum.UpdateType) Then
+                    If .InsertUpdateRecord(DataUpdateEnum.Update) Then
                         UpdateDepMstForFDIntRev = True
                     Else
                         UpdateDepMstForFDIntRev = False

@@ -463,7 +463,7 @@ Bye:
                     ' record is not written and Msg0142 is added.
                     If UpdateDepositMasterForRateChange() Then
 
-                        If Me.InsertUpdateRecord(Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.ModifyMode, Solroza.Banking.CBS.Enums.EnumClass.TransactionPassRejectEnum.Pass) Then
+                        If Me.InsertUpdateRecord(Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.Update, Solroza.Banking.CBS.Enums.EnumClass.TransactionPassRejectEnum.Pass) Then
                             PassRejectFDRateChange = True
                             Me.UpdateChangeHistory(Me.BranchCode, "TRNFIXEDDEPOSIT", Me.Acno, pnSpr, Solroza.Banking.CBS.Enums.EnumClass.AuthOptionsEnum.Passed, CShort(Me.AuthorisationNode), pnAuto)
                         End If
@@ -474,7 +474,7 @@ Bye:
                     End If
                 ElseIf pntPassReject = Solroza.Banking.CBS.Enums.EnumClass.TransactionPassRejectEnum.Reject Then
                     Me.ConvAuthorised = 9
-                    If Me.InsertUpdateRecord(Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.ModifyMode, Solroza.Banking.CBS.Enums.EnumClass.TransactionPassRejectEnum.Pass) Then
+                    If Me.InsertUpdateRecord(Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.Update, Solroza.Banking.CBS.Enums.EnumClass.TransactionPassRejectEnum.Pass) Then
                         PassRejectFDRateChange = True
                         Me.UpdateChangeHistory(Me.BranchCode, "TRNFIXEDDEPOSIT", Me.Acno, pnSpr, Solroza.Banking.CBS.Enums.EnumClass.AuthOptionsEnum.Reject, CShort(Me.AuthorisationNode), pnAuto)
                     End If

@@ -141,7 +141,7 @@ Partial Public Class bTrnFixedDeposit
                     .TDSReceived += pTDSAmt
                 End If
 
-                UpdateDepositMst = .InsertUpdateRecord(DataUpdateEnum.clsEdit)
+                UpdateDepositMst = .InsertUpdateRecord(DataUpdateEnum.Update)
             End With
 
         Catch ex As Exception
@@ -175,7 +175,7 @@ Partial Public Class bTrnFixedDeposit
                     If mLien.GetRecord(mDRow("Auto")) = True Then
                         With mLien
                             .Indicator = 9
-                            mRetVal = .InsertUpdateRecordForCancellation(DataUpdateEnum.clsEdit)
+                            mRetVal = .InsertUpdateRecordForCancellation(DataUpdateEnum.Update)
                         End With
                     End If
                     '            ''***************************************************************
@@ -210,7 +210,7 @@ Partial Public Class bTrnFixedDeposit
                         .AcNo = pAcno
                         .DepositNumber = pNewDepNo
                         .Indicator = 0
-                        mRetVal = .InsertUpdateRecordForCancellation(DataUpdateEnum.clsAdd)
+                        mRetVal = .InsertUpdateRecordForCancellation(DataUpdateEnum.Insert)
                     End With
                     mNewLien = Nothing
 
@@ -265,7 +265,7 @@ Partial Public Class bTrnFixedDeposit
                         .Status = 1
                     End If
 
-                    mRetVal = .InsertUpdateRecord(DataUpdateEnum.clsEdit)
+                    mRetVal = .InsertUpdateRecord(DataUpdateEnum.Update)
 
                 End With
 
@@ -275,7 +275,7 @@ Partial Public Class bTrnFixedDeposit
                     With mCurDailyTrn
                         If mDepositMaster.GetRecord(.AcNo, .DepositNumber, CType(0, TrnFDOptionEnum), Nothing, 0, 0) = True Then
                             mDepositMaster.Status = 9
-                            mDepositMaster.InsertUpdateRecord(DataUpdateEnum.clsEdit)
+                            mDepositMaster.InsertUpdateRecord(DataUpdateEnum.Update)
                         End If
                     End With
                 End If

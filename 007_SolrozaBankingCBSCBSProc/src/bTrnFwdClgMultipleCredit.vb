@@ -284,7 +284,7 @@ Public Class bTrnFwdClgMultipleCredit
 
             ' GetRecord replaces rsMain here, and if it returns a row, FillProperties overwrites
             ' the caller's values before FillRs copies them back.
-            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.enmUAddNew Then
+            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 GetRecord(0, TrnDate, BranchCode, 0)
                 dr = rsMain.NewRow
 

@@ -297,7 +297,7 @@ Public Class bTrnGovernment
             dTrnGovernment = New Solroza.Banking.CBS.CBSData.dTrnGovernment
             ' This path is also taken when rsMain is Nothing, which is the case before any
             ' GetRecord and after Dispose.
-            If (rsMain Is Nothing) Or UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.AddNew Then
+            If (rsMain Is Nothing) Or UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' GetRecord with Auto 0 supplies a table with the column layout. This relies
                 ' on it returning no rows, since otherwise its FillProperties overwrites the
                 ' caller's values and FillRs fills that loaded row rather than the new one.

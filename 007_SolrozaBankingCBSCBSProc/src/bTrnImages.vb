@@ -273,14 +273,14 @@ Public Class bTrnImages
             ' The lookup below only fetches an empty table with the row layout. It must find no
             ' row for Auto 0 on this date and branch. A found row would run FillProperties and
             ' overwrite the values the caller set, before FillRs copies them into the row.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.NewDataMode Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' The data layer must return a table here even when nothing matches. If it returns
                 ' Nothing, rsMain becomes Nothing and the Rows.Add below throws.
                 Call GetRecord(0, TrnDate, BranchCode)
             End If
 
-            If UpdateMode = DataUpdateEnum.NewDataMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 rsMain.Rows.Add(rsMain.NewRow)
             End If
 
@@ -609,12 +609,12 @@ Public Class bTrnDocuments
 
             ' Same layout fetch as in bTrnImages, using Auto -1. A row found with that key would
             ' refill every property from the database before FillRs runs.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.NewDataMode Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 Call GetRecord(-1)
             End If
 
-            If UpdateMode = DataUpdateEnum.NewDataMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 rsMain.Rows.Add(rsMain.NewRow)
             End If
 

@@ -374,7 +374,7 @@ Public Class bTrnIncomeLekage
             rsTrnIncomeLekage = New dTrnIncomeLekage
             ' Or evaluates both sides, which is harmless here because neither side has side
             ' effects.
-            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.InsertFlag Then
+            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' Loads the table layout for a new row through a key lookup. FillRs writes into
                 ' Rows(0), so the added row is the one filled only when this lookup returns no
                 ' rows. If it matched, FillProperties would also overwrite the properties before

@@ -324,9 +324,9 @@ Public Class bTrnLoanDetails : Inherits BusinessCommon
             mDatAccess = New CBSData.dTrnLoanDetails()
             ' Loads rsMain first when nothing is loaded yet, or when updating, so FillRs has a
             ' table to write into.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.ADFUpdateMode Then GetRecord(TrnDate, 0, 0)
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Update Then GetRecord(TrnDate, 0, 0)
             ' Add mode appends a new row to the table before the properties are copied in.
-            If UpdateMode = DataUpdateEnum.ADFAddMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 dr = rsMain.NewRow()
                 rsMain.Rows.Add(dr)
             End If

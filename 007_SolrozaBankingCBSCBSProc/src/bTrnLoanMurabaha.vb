@@ -271,7 +271,7 @@ Public Class bTrnLoanMurabaha : Inherits BusinessCommon
             If Me.rsMain Is Nothing Then Me.rsMain = New DataTable
 
 
-            If UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.Add Then
+            If UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' Key 0 is loaded to get the table's columns for the new row. FillRs writes
                 ' Rows(0), so the appended row is the one filled only when key 0 returns no
                 ' rows.

@@ -416,7 +416,7 @@ Public Class bTrnLocker
         Dim Obj As dTrnLocker
         Try
             Obj = New dTrnLocker
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.daAdd Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 ' FillRs writes only Rows(0), so the appended row is the one saved only when this
                 ' lookup finds no row. In that case the properties are not reloaded, which keeps
                 ' the values the caller set.

@@ -149,11 +149,11 @@ Public Class bTrnMemoDetails
         Dim Obj As dTrnMemoDetails
         Try
             Obj = New dTrnMemoDetails
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.daAdd Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord(Nothing)
             End If
-            If UpdateMode = DataUpdateEnum.daAdd Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 Dim dr As DataRow = rsMain.NewRow
                 rsMain.Rows.Add(dr)
             End If

@@ -1,4 +1,4 @@
-Imports Solroza.Banking.CBS.CBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports System.Transactions
 
 ''' <summary>

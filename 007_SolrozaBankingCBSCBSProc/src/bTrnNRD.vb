@@ -153,7 +153,7 @@ ErrorHandler:
               UData = New dTrnNRD()
               ' For an insert, or when nothing has been loaded yet, this loads the table shape
               ' through a DailyAuto 0 lookup and adds one blank row for FillRs to fill.
-              If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.INSERT_DATA Then
+              If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                   GetRecordByDailyAuto(0, TrnDate)
                   dr = rsMain.NewRow
                   rsMain.Rows.Add(dr)

@@ -396,14 +396,14 @@ Public Class bTrnNormalAscii
             objDTrnNormalAscii = New dTrnNormalAscii()
             'Check if the update mode is add or not. And also check if the rsMain recordset is nothing then
             'add a new row to the rsMain recordset.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.NewDataMode Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 'Create an instance of the empty  recordset   
                 rsMain = New DataTable
                 'Get the record again
                 GetRecord(BranchCode, BatchID, PrimaryAcno, 0)
             End If
             'Check if the update mode is add then add a new record to the recordset
-            If UpdateMode = DataUpdateEnum.NewDataMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 Dim NewRowRsMain As DataRow = rsMain.NewRow
                 rsMain.Rows.Add(NewRowRsMain)
             End If
@@ -586,7 +586,7 @@ Public Class bTrnNormalAscii
 
                         ' Entries of this group are posted with Credit nature, and the rows of the
                         ' next two groups with Debit nature.
-                        If intPassRej = TransactionPassRejectEnum.PassEnum Then
+                        If intPassRej = TransactionPassRejectEnum.Pass Then
                             With objDailyTrn
                                 .AcNo = Dr.Item("Acno")
                                 ' dblAcNo keeps the account of the last row handled in this loop.
@@ -648,7 +648,7 @@ Public Class bTrnNormalAscii
                         Dr.Item("Supervisor") = lgSpr
                         Dr.Item("AuthorisationNode") = lgAuthoNode
 
-                        If intPassRej = TransactionPassRejectEnum.PassEnum Then
+                        If intPassRej = TransactionPassRejectEnum.Pass Then
                             'Call the DailyTransactions business class
                             With objDailyTrn
                                 .AcNo = Dr.Item("Acno")
@@ -799,7 +799,7 @@ Public Class bTrnNormalAscii
                             rowDTable.Item("InValid") = 1
                         End If
                     Next
-                    If intPassRej = TransactionPassRejectEnum.PassEnum Then
+                    If intPassRej = TransactionPassRejectEnum.Pass Then
                         'Generate Common Amt ( Credit Leg ) Transaction
                         With objDailyTrn
                             ' The summed amount is posted once to the batch's primary account,

@@ -359,7 +359,7 @@ Public Class bTrnOthPayment : Inherits BusinessCommon : Implements IDisposable
 
       Try
          Dl = New dTrnOthPayment()
-         If UpdateMode = DataUpdateEnum.NewRec Then
+         If UpdateMode = DataUpdateEnum.Insert Then
             rsMain = New DataTable
             ' Transaction number 0 is used to get a table from the data layer that NewRow can
             ' build on. This relies on that lookup returning no row; if a row came back,
@@ -438,7 +438,7 @@ Public Class bTrnOthPayment : Inherits BusinessCommon : Implements IDisposable
                ' When IsValid is False nothing is posted here, DailyAuto is left unchanged, and
                ' mTrnScrollID stays 0.
                If .IsValid Then
-                  If .InsertUpdateRecord(DataUpdateEnum.NewRec) Then
+                  If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                      i = .TrnAuto
                      ' Keeps the transaction number of the credit entry so that InsUpdPayToGov can
                      ' pass it to InsUpdForGov.
@@ -494,7 +494,7 @@ Public Class bTrnOthPayment : Inherits BusinessCommon : Implements IDisposable
             Else
                .TrnType = 1
             End If
-            If .InsertUpdateRecord(DataUpdateEnum.NewRec) Then
+            If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                PostAcEntryforTDSGovPay = False
                GoTo ExitFunction
             Else

@@ -142,7 +142,7 @@ Public Class bTrnPassBook : Inherits BusinessCommon
                 End If
                 ' Outside add mode the row loaded by GetRecord is overwritten, so GetRecord must
                 ' have found a record first.
-                If UpdateMode = EnumClass.DataUpdateEnum.AddMode Then
+                If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                     rsNew = rsMain.NewRow()
                     rsMain.Rows.Add(rsNew)
                 End If

@@ -122,11 +122,11 @@ Public Class bTrnPassingInd : Inherits BusinessCommon
                 ' Add mode always discards the current table and reloads it by the current TrnDate
                 ' and BranchCode, so each repeated add from GeneratePassIndEntries starts from a
                 ' newly loaded table.
-                If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.AddMode Then
+                If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                     rsMain = New DataTable
                     GetRecord(0, TrnDate, BranchCode)
                 End If
-                If UpdateMode = EnumClass.DataUpdateEnum.AddMode Then
+                If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                     rsNew = rsMain.NewRow()
                     rsMain.Rows.Add(rsNew)
                 End If
@@ -159,7 +159,7 @@ Public Class bTrnPassingInd : Inherits BusinessCommon
                     ReasonCode = ArrData(i)
                     TrnDate = pTrnDate
                     Remarks = pRemarks
-                    InsertUpdateRecord(EnumClass.DataUpdateEnum.AddMode)
+                    InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                 Next
             End If
         Catch ex As Exception

@@ -230,7 +230,7 @@ Public Class bTrnPensionPayment : Inherits BusinessCommon : Implements IDisposab
     Public Function InsertUpdateRecord(ByRef UpdateMode As DataUpdateEnum) As Boolean
         Try
             Dim lData As New CBSData.dTrnPensionPayment
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.NewDataMode Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' GetRecord(0) replaces rsMain with the data layer's table, which gives the new
                 ' row its columns. This relies on no row having Auto 0. A match would reload the

@@ -231,7 +231,7 @@ Public Class bTrnPointDetails : Inherits BusinessCommon
         Dim lData As dTrnPointDetails
         Try
             lData = New dTrnPointDetails
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.NewDataMode Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 ' The lookup with account 0 and branch 0 fetches the table for the new row's
                 ' columns and relies on no row matching. A match would reload the properties from
                 ' that row and leave it as row 0, so FillRs would write over it rather than the

@@ -790,13 +790,13 @@ Public Class bTrnRemitDetails
             ' does return a row, GetRecord also runs FillProperties, and the values set on this
             ' object are overwritten by that row. TrnDate must hold a date here, because it is
             ' converted to GetRecord's Date parameter and DBNull cannot be converted.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.AddMode Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord(BranchCode, TrnDate, 0)
             End If
             ' FillRs writes into Rows(0). The row added here is the one that gets filled only when
             ' the AutoID 0 lookup came back with no rows.
-            If UpdateMode = DataUpdateEnum.AddMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 Dim dr As DataRow = rsMain.NewRow
                 rsMain.Rows.Add(dr)
             End If

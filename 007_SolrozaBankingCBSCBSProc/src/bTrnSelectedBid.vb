@@ -399,7 +399,7 @@ Public Class bTrnSelectedBid
         Try
             Dim objData As New CBSData.dTrnSelectedBid
             ' Or evaluates both conditions, and both are plain tests, so this does no harm here.
-            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.dAddNew Then
+            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' Key 0 is loaded so that rsMain holds the table shape returned by the data layer.
                 ' The new row is then added to that table.
                 Me.GetRecord(0)

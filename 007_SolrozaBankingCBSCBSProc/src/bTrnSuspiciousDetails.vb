@@ -346,7 +346,7 @@ Public Class bTrnSuspiciousDetails
         Dim dTrnSuspiciousDetails As dTrnSuspiciousDetails
         Try
             dTrnSuspiciousDetails = New dTrnSuspiciousDetails()
-            If UpdateMode = DataUpdateEnum.InsertAll Then Return InsertRecord()
+            If UpdateMode = DataUpdateEnum.Insert Then Return InsertRecord()
             Call FillRecord()
             ret = dTrnSuspiciousDetails.InsertRecord(dtMain)
             dTrnSuspiciousDetails = Nothing

@@ -229,7 +229,7 @@ Public Class bTrnTellerReversals
         Dim flgSucc As Boolean
         Dim dTrnTellerReversals As New dTrnTellerReversals
         Try
-            If pInd = DataUpdateEnum.Add Then
+            If pInd = DataUpdateEnum.Insert Then
                 dsMain = dTrnTellerReversals.GetRecord(0)
                 dRow = dsMain.NewRow
                 dsMain.Rows.Add(dRow)
@@ -481,7 +481,7 @@ Public Class bTrnTellerReversals
                 .mvarAuthoNode = .mvarEntryNode
 
                 ' The reversal record is stored first. If it fails, no cash transaction is posted.
-                If Not Me.InsertUpdateRecord(DataUpdateEnum.Add) Then
+                If Not Me.InsertUpdateRecord(DataUpdateEnum.Insert) Then
                     ErrorStr = "Error While Storing Reversal Entry Details"
                     Return False
                 End If
@@ -532,7 +532,7 @@ Public Class bTrnTellerReversals
                     .IsReversed = 1
                     .DivertForAutho = False
 
-                    GenerateReversalEntries = .InsertUpdateRecord(DataUpdateEnum.Add, False, 0)
+                    GenerateReversalEntries = .InsertUpdateRecord(DataUpdateEnum.Insert, False, 0)
                 End With
             End With
 

@@ -430,7 +430,7 @@ Public Class bTrnThirdPartyProduct
 
             ' Reloading with Auto 0 gives rsMain the table columns that NewRow and FillRs need. Or
             ' evaluates both sides, which is harmless because UpdateMode is an enum.
-            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.AddMode Then
+            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' This goes through GetRecord, so if the fetch returns a row, FillProperties
                 ' overwrites the properties set by the caller.
@@ -441,7 +441,7 @@ Public Class bTrnThirdPartyProduct
 
             ' FillRs fills Rows(0), so the new row is the one saved only when the fetch above
             ' returned no rows.
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.AddMode Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 lRowNew = rsMain.NewRow
                 rsMain.Rows.Add(lRowNew)
             End If

@@ -291,14 +291,14 @@ Partial Public Class bTrnUtility
 
             ' In insert mode, or when nothing has been loaded, GetRecord with entry number 0
             ' reloads rsMain so the table has the columns the new row needs.
-            If Me.rsMain Is Nothing Or UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.InsertMode Then
+            If Me.rsMain Is Nothing Or UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.Insert Then
                 Me.rsMain = New DataTable
                 GetRecord(0, TrnDate, Me.BranchCode)
             End If
 
             ' FillRs fills only Rows(0), so in insert mode the added row must be the table's only
             ' row.
-            If UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.InsertMode Then
+            If UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.Insert Then
                 Dim rsNew As DataRow
                 rsNew = rsMain.NewRow
                 rsMain.Rows.Add(rsNew)

@@ -779,7 +779,7 @@ Partial Public Class bTrnWrittenOff
                 objAct.AccountMaster.GetRecord(objAct.AcNo, True)
                 .InterestInd7 = .InterestInd7 - Me.Int7Charges
                 .InsuranceChg = .InsuranceChg - Me.Insurance
-                .InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                .InsertUpdateRecord(DataUpdateEnum.Update)
             End With
 
             ' An entry with Amount 0 or less posts no write-off pair but is still marked
@@ -847,7 +847,7 @@ Partial Public Class bTrnWrittenOff
 
             ' IsPassed comes from this save alone, because every voucher result has already been
             ' checked above.
-            IsPassed = Me.InsertUpdateRecord(DataUpdateEnum.UpdateData)
+            IsPassed = Me.InsertUpdateRecord(DataUpdateEnum.Update)
 
         Catch ex As Exception
             Throw VSTLError(ex, "Pass", g_modName)
@@ -1388,7 +1388,7 @@ Partial Public Class bTrnWrittenOff
                         .DueCharges = .DueCharges - Charges
                         .DueInterest = .DueInterest - Interest
                         .DueSilentInterest = .DueSilentInterest + Interest
-                        .InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                        .InsertUpdateRecord(DataUpdateEnum.Update)
 
                     End If
 
@@ -1427,7 +1427,7 @@ Partial Public Class bTrnWrittenOff
                         .PenalInterestInd7 = 0
                     End If
 
-                    .InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                    .InsertUpdateRecord(DataUpdateEnum.Update)
                 End If
             End With
 
@@ -1438,7 +1438,7 @@ Partial Public Class bTrnWrittenOff
                 objLoanhistory.MarkWrittenOffRejected(Me.WriteOffAuto)
             End If
 
-            IsPassed = Me.InsertUpdateRecord(DataUpdateEnum.UpdateData)
+            IsPassed = Me.InsertUpdateRecord(DataUpdateEnum.Update)
 
         Catch ex As Exception
             Throw VSTLError(ex, "PassWaive", g_modName)
@@ -1486,7 +1486,7 @@ Partial Public Class bTrnWrittenOff
             Me.Authorised = 1
             Me.Status = 9
 
-            IsPassed = Me.InsertUpdateRecord(DataUpdateEnum.UpdateData)
+            IsPassed = Me.InsertUpdateRecord(DataUpdateEnum.Update)
         Catch ex As Exception
             Throw VSTLError(ex, "Reject", g_modName)
         End Try
@@ -1564,7 +1564,7 @@ Partial Public Class bTrnWrittenOff
                             .Acno = AcNo
                             .BranchCode = BranchCode
                             .DueSilentInterest = .DueSilentInterest - Int7Charges
-                            .InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                            .InsertUpdateRecord(DataUpdateEnum.Update)
                         End With
 
                     End If
@@ -1573,11 +1573,11 @@ Partial Public Class bTrnWrittenOff
                         ' Uses the account master figures read at the top of this method, without
                         ' a reload.
                         .InterestInd7 = .InterestInd7 - Me.Int7Charges
-                        .InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                        .InsertUpdateRecord(DataUpdateEnum.Update)
                     End With
 
                     Me.Authorised = 1
-                    IsPassed = Me.InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                    IsPassed = Me.InsertUpdateRecord(DataUpdateEnum.Update)
 
                 End If
             End If
@@ -1642,18 +1642,18 @@ Partial Public Class bTrnWrittenOff
                         .Acno = AcNo
                         .BranchCode = BranchCode
                         .DueSilentInterest = .DueSilentInterest + Int7Charges
-                        .InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                        .InsertUpdateRecord(DataUpdateEnum.Update)
                     End With
 
                 End If
 
                 With objAct.AccountMaster
                     .InterestInd7 = .InterestInd7 + Me.Int7Charges
-                    .InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                    .InsertUpdateRecord(DataUpdateEnum.Update)
                 End With
 
                 Me.Authorised = 1
-                IsPassed = Me.InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                IsPassed = Me.InsertUpdateRecord(DataUpdateEnum.Update)
 
             End If
 

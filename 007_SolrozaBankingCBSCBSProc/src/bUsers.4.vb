@@ -56,7 +56,7 @@ Partial Public Class bUsers
                     End If
                 End If
                 rstTemp = Nothing
-                If InsertUpdateRecord(EnumClass.DataUpdateEnum.uCorrection) Then
+                If InsertUpdateRecord(EnumClass.DataUpdateEnum.Update) Then
 
                     ''Marking the Cashier Account Entry inactive
                     Dim rsGen As New DataTable
@@ -188,7 +188,7 @@ Partial Public Class bUsers
                 blnReject = True
                 AuthorisedBy = AuthorisedByOld
                 Authorised = 1
-                If InsertUpdateRecord(EnumClass.DataUpdateEnum.uCorrection) Then
+                If InsertUpdateRecord(EnumClass.DataUpdateEnum.Update) Then
 
                     ''Marking the Cashier Account Entry inactive
                     Dim rsGen As New DataTable

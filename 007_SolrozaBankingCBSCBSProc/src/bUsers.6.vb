@@ -3,7 +3,7 @@ Option Explicit On
 
 Imports System.Transactions
 Imports Solroza.Banking.CBS.CBSData
-Imports Solroza.Banking.CBS.iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 
 Partial Public Class bUsers
     Inherits BusinessCommon

@@ -808,7 +808,7 @@ Partial Public Class bUsers
         Dim rsData As New CBSData.dUsers
         Try
             ErrorStr = ""
-            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.cNew Then
+            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
             End If
             ErrorStr = ""
@@ -819,7 +819,7 @@ Partial Public Class bUsers
                 ErrorStr = GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0221")
                 Exit Function
             End If
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.cNew Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 Me.GetRecord(0)
                 Me.CreationDate = rsWork & " " & Now.ToString("HH:mm:ss")
                 Me.ModificationDate = DBNull.Value
@@ -839,7 +839,7 @@ Partial Public Class bUsers
             InsertUpdateRecord = rsData.InsertUpdateRecord(rsMain)
             Me.code = rsMain.Rows(0).Item("Code")
 
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.cNew Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 If Me.BranchCode = 0 Then Me.BranchCode = 9999
                 ADDChangeHistory(Me.BranchCode, "Users", "Code", CStr(Me.code), "New Code " & CStr(Me.code) & "-" & Me.AlphaCode, Me.mvarCode, 0, Me.CreatedBy, 0, 0, Me.mvarNode, Me.mvarCode, 0, DBNull.Value, Nothing, 0)
             End If
@@ -926,7 +926,7 @@ Partial Public Class bUsers
                     .TerminalNo = CurrentNodeID
                     .UserId = Me.code
                     .AppServerName = Me.AppServerName
-                    .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.cNew)
+                    .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert)
                 End With
                 Exit Function
             End If
@@ -941,7 +941,7 @@ Partial Public Class bUsers
                         .TerminalNo = CurrentNodeID
                         .UserId = Me.code
                         .AppServerName = Me.AppServerName
-                        .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.cNew)
+                        .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert)
                     End With
                     Exit Function
                 End If
@@ -991,7 +991,7 @@ Partial Public Class bUsers
                             .TerminalNo = CurrentNodeID
                             .UserId = Me.code
                             .AppServerName = Me.mvarAppServerName
-                            .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.cNew)
+                            .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert)
                         End With
                         bLogInHist = Nothing
                         rtn = rsData.UpdateLoginDetails(Me.code, Me.LoggedIn, CurrentNodeID)

@@ -197,7 +197,7 @@ Public Class bUtilityMaster
                 ' ChargesPLAcName is refreshed only for a positive number. Otherwise it keeps the
                 ' name from an earlier load.
                 If ChargesPLAcno > 0 Then ChargesPLAcName = gAccountName(ChargesPLAcno)
-                ServiceTypeDescr = gStatisticsDescr(spStatictics.spUProd, ServiceType)
+                ServiceTypeDescr = gStatisticsDescr(Enums.iEnumClass.spStatictics.spUProd, ServiceType)
 
                 Return True
             End If
@@ -217,7 +217,7 @@ Public Class bUtilityMaster
             ' Update mode relies on rsMain still holding the row loaded by GetRecord(pAcNo). When
             ' rsMain is Nothing, it is reloaded for account 0 instead, and FillRs then writes into
             ' whatever that load returns as Rows(0).
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Add Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' GetRecord replaces rsMain with the table returned for account 0, so the new
                 ' DataTable above is never used. When that load returns a row, FillProperties also
@@ -228,7 +228,7 @@ Public Class bUtilityMaster
             ' The new row goes after any rows already loaded. FillRs and FillProperties touch only
             ' Rows(0), so the new row is the one written only when the load for account 0 returned
             ' no rows.
-            If UpdateMode = DataUpdateEnum.Add Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 Dim dtNewRow As DataRow = rsMain.NewRow
                 rsMain.Rows.Add(dtNewRow)
             End If
@@ -249,7 +249,7 @@ Public Class bUtilityMaster
 
             ' New records get a single history entry for the account number. Field-level history
             ' is written only in update mode.
-            If UpdateMode = DataUpdateEnum.Add Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' This writes to the public field, so the default also applies to every later call
                 ' on this instance.
                 If CorrectedBranchCode = 0 Then CorrectedBranchCode = 9999
@@ -332,7 +332,7 @@ Public Class bUtilityMaster
             Else
                 ' The description is refreshed here so it matches a service type the user has just
                 ' changed.
-                ServiceTypeDescr = gStatisticsDescr(spStatictics.spUProd, ServiceType)
+                ServiceTypeDescr = gStatisticsDescr(Enums.iEnumClass.spStatictics.spUProd, ServiceType)
             End If
         Catch ex As Exception
             Throw VSTLError(ex, "IsValid", gModuleName)

@@ -334,7 +334,7 @@ ExitProc:
             Me.ErrorStr = "" & ""
             Dim rsTmp As DataTable
 
-            If UpdateMode = DataUpdateEnum.InsertMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' An existing row with Status 9 may be inserted over. Any other existing row fails
                 ' the insert with Trn0001.
                 rsTmp = ds.GetRecord(GlPlAcNo, Nothing)
@@ -364,7 +364,7 @@ ExitProc:
                 ' A new record always starts at Status 0, before any pass or reject.
                 Me.Status = 0
             End If
-            If UpdateMode = DataUpdateEnum.EditMode Then
+            If UpdateMode = DataUpdateEnum.Update Then
                 ' Must run before FillRs, because it compares the still unchanged stored row with
                 ' the new property values.
                 RecordChanges()
@@ -375,13 +375,13 @@ ExitProc:
             ' back as 0.
             FillProperties()
             'ONLY FOR INSERT MODE
-            If UpdateMode = DataUpdateEnum.InsertMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' A branch code of 0 is written to history as 9999. RecordChanges applies the same
                 ' rule.
                 If CorrectedBranchCode = 0 Then
                     CorrectedBranchCode = 9999
                 End If
-                ADDChangeHistory(CorrectedBranchCode, "VATGLPLMaster", "GlPlAcNo", GlPlAcNo, "New GlPlAcNo " & GlPlAcNo, GlPlAcNo, 0, CorrectedOpr, CorrectedOpr, DataUpdateEnum.InsertMode, CorrectedNode, GlPlAcNo, 0, Nothing, Nothing, 0)
+                ADDChangeHistory(CorrectedBranchCode, "VATGLPLMaster", "GlPlAcNo", GlPlAcNo, "New GlPlAcNo " & GlPlAcNo, GlPlAcNo, 0, CorrectedOpr, CorrectedOpr, DataUpdateEnum.Insert, CorrectedNode, GlPlAcNo, 0, Nothing, Nothing, 0)
             End If
             ds = Nothing
             InsertUpdateRecord = ExeSuccess
@@ -412,12 +412,12 @@ ExitLine:
                     Me.Status = TransactionStatus.Pass
                     ' Edit mode saves through RecordChanges, so the supervisor's decision is
                     ' written to change history.
-                    If Me.InsertUpdateRecord(DataUpdateEnum.EditMode) Then
+                    If Me.InsertUpdateRecord(DataUpdateEnum.Update) Then
                         PassReject = True
                     End If
                 ElseIf pntPassReject = TransactionPassRejectEnum.Reject Then
                     Me.Status = TransactionStatus.Rejected
-                    If Me.InsertUpdateRecord(DataUpdateEnum.EditMode) Then
+                    If Me.InsertUpdateRecord(DataUpdateEnum.Update) Then
 
                         PassReject = True
                     End If
@@ -704,7 +704,7 @@ ExitProc:
                         ' A payment record is written only when the journal passes validation and
                         ' inserts. A row that fails gets no payment, and the function still
                         ' returns True.
-                        If .InsertUpdateRecord(DataUpdateEnum.InsertMode) Then
+                        If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                             With objVatPayment
                                 .BranchCode = pBranchCode
                                 .TrnDate = pApplyDate
@@ -719,7 +719,7 @@ ExitProc:
                                 .VATAmount = r("DRVatAmount")
                                 .VATPatternNo = r("VATPatternNo")
                                 .Status = 0
-                                .InsertUpdateRecord(DataUpdateEnum.InsertMode)
+                                .InsertUpdateRecord(DataUpdateEnum.Insert)
                             End With
                         End If
                     End If

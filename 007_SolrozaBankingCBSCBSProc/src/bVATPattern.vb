@@ -226,7 +226,7 @@ Partial Public Class bVATPattern
     Public Function InsertUpdateRecord(ByRef UpdateMode As DataUpdateEnum) As Boolean
         Try
             With New dVATPattern
-                If UpdateMode = DataUpdateEnum.INSERTDATA Then
+                If UpdateMode = DataUpdateEnum.Insert Then
                     rsMain = New DataTable
                     ' GetRecord(0) replaces rsMain with the table from the data layer, so the
                     ' added row gets its columns. This relies on Auto 0 returning no rows, because
@@ -247,7 +247,7 @@ Partial Public Class bVATPattern
                 ' Reloads the properties from the saved row, so AutoID shows the Auto it holds
                 ' before the history entry is written.
                 FillProperties()
-                If UpdateMode = DataUpdateEnum.INSERTDATA Then
+                If UpdateMode = DataUpdateEnum.Insert Then
 
                     ' This overwrites the public field itself, so later calls on this instance
                     ' also use 9999.
@@ -316,7 +316,7 @@ Partial Public Class bVATPattern
                         ' status and so on) from the current property values, so the caller must
                         ' set them before this call. EffectiveFrom and EffectiveTo were set from
                         ' the new dates above.
-                        bValue = InsertUpdateRecord(DataUpdateEnum.INSERTDATA)
+                        bValue = InsertUpdateRecord(DataUpdateEnum.Insert)
                     End If
                 End If
                 ' Returns True whenever no exception is raised, including when no row matched

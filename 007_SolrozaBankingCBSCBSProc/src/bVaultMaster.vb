@@ -299,7 +299,7 @@ Public Class bVaultMaster
             If IsNothing(rsMain) Then
                 rsMain = New DataTable
             End If
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Adding Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' Used for the column layout of the table. Its result is ignored, and when nothing
                 ' is found it still sets ErrorStr to the not-found message. FillRs writes Rows(0),
                 ' so the added row is the one filled only when this lookup returns no rows.
@@ -597,7 +597,7 @@ Public Class bVaultMaster
                 Using objScope As New TransactionScope(udtTransScopeOption, transactionOptions)
                     ' Goes through RecordChanges and FillRs inside the scope, so the history rows
                     ' share the scope with the update.
-                    If InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Updating) Then
+                    If InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update) Then
                         objVaultOperation = New dVaultMaster
 
                         objVaultOperation.InsertIntoVaultOperation(Me.Code, BranchCode, Operationmode, OperationEntryDate, EntryOpr, iSpr)
@@ -641,7 +641,7 @@ Public Class bVaultMaster
                     End If
                     OperationSpr = iSpr
 
-                    If InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Updating) Then
+                    If InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update) Then
                         Reject = True
                     Else
                         Reject = False

@@ -97,7 +97,7 @@ Public Class bVaultType
             With rsMain
                 Dim myCurrentRow As DataRow
                 Try
-                    If UpdateMode = DataUpdateEnum.enuInsertData Then
+                    If UpdateMode = DataUpdateEnum.Insert Then
                         myCurrentRow = .NewRow()
                         myCurrentRow.Item("BaseType") = IIf(BaseType = 0, DBNull.Value, BaseType)
                         myCurrentRow.Item("Description") = IIf(Description = "", DBNull.Value, Description)
@@ -165,10 +165,10 @@ Public Class bVaultType
             ' Called only to set rsMain to the table returned for key 0, and its result is
             ' ignored. FillRs then adds the new row to that table, so it must carry the expected
             ' columns.
-            If UpdateMode = DataUpdateEnum.enuInsertData Then GetRecord(0)
+            If UpdateMode = DataUpdateEnum.Insert Then GetRecord(0)
             ' Must run before FillRs. Row 0 still holds the stored values here, and once FillRs
             ' copies the properties in there would be no differences left to log.
-            If UpdateMode = DataUpdateEnum.enuUpdateData Then RecordChanges()
+            If UpdateMode = DataUpdateEnum.Update Then RecordChanges()
             FillRs(UpdateMode, PEnUs)
             InsertUpdateRecord = objData.InsertUpdateRecord(rsMain, PEnUs, VaultType)
             If InsertUpdateRecord Then
@@ -176,7 +176,7 @@ Public Class bVaultType
                 ' is the new row only if the table for key 0 came back empty.
                 FillProperties()
             End If
-            If UpdateMode = DataUpdateEnum.enuInsertData Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' A branch code of 0 counts as unset and becomes 9999. The replaced value stays on
                 ' the object for later calls.
                 If CorrectedBranchCode = 0 Then

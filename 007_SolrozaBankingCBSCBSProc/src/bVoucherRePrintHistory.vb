@@ -127,7 +127,7 @@ Public Class bVoucherRePrintHistory
             End If
             ' GetRecord(0) sets rsMain and its result is ignored. FillRs fills row 0, so the blank
             ' row added here is the one filled only when the table for key 0 comes back empty.
-            If UpdateMode = DataUpdateEnum.enuInsertData Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 GetRecord(0)
                 rsMain.Rows.Add(rsMain.NewRow)
             End If

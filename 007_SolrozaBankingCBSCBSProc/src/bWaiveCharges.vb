@@ -275,7 +275,7 @@ Public Class bWaiveCharges
             If IsNothing(rsMain) Then
                 rsMain = New DataTable()
             End If
-            If UpDateMode = DataUpdateEnum.dAdd Then
+            If UpDateMode = DataUpdateEnum.Insert Then
                 ' Reloads key 0 so that NewRow has the table's columns, and this lookup's Boolean
                 ' result is not used. With an empty table the appended row is Rows(0), the one
                 ' FillRs writes.

@@ -128,7 +128,7 @@ Public Class bWorkingHoursTiming
 
         Try
             If IsNothing(rsMain) Then rsMain = New DataTable
-            If UpdateMode = DataUpdateEnum.enuDataAdd Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' Key 0 is loaded only to get the column layout for NewRow. FillRs writes Rows(0),
                 ' so the new row is filled only when key 0 returns no rows.
                 GetRecord(0)

@@ -306,13 +306,13 @@ Public Class bYearwiseBudget
         Try
             DBAccess = New dYearwiseBudget
 
-            If UpdateMode = DataUpdateEnum.NewDataMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 If Me.rsMain Is Nothing Then
                     Me.rsMain = New System.Data.DataTable
                 End If
             End If
 
-            If UpdateMode = DataUpdateEnum.NewDataMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' Loads the table for keys 0, 0, 0 only to get its columns for NewRow. If a row
                 ' with those keys exists, FillProperties overwrites the caller's values before
                 ' FillRs runs.

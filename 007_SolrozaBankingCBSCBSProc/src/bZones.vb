@@ -95,7 +95,7 @@ Public Class bZones
                 Me.rsMain = New System.Data.DataTable
             End If
 
-            If UpdateMode = DataUpdateEnum.NewDataMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' Loads zone 0 only to get the table's columns. It relies on no zone with code 0
                 ' existing, or that zone's values would replace the properties.
                 Me.GetRecord(0)

@@ -15,11 +15,11 @@ Module basGen
             ' without case, falls back to SQL Server.
             Select Case UCase(ConfigurationManager.AppSettings("DBType").Trim)
                 Case "SQL"
-                    DataBaseName = DataBaseTypeEnum.SQLDataBase
+                    DataBaseName = DataBaseTypeEnum.SQLSERVER
                 Case "ORACLE"
-                    DataBaseName = DataBaseTypeEnum.OracleDataBase
+                    DataBaseName = DataBaseTypeEnum.ORACLE
                 Case Else
-                    DataBaseName = DataBaseTypeEnum.SQLDataBase
+                    DataBaseName = DataBaseTypeEnum.SQLSERVER
             End Select
         End Get
     End Property

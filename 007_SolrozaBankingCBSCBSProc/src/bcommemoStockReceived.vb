@@ -230,11 +230,11 @@ Public Class bcommemoStockReceived
         Dim dmatmain As New dcommemoStockReceived
         Try
             dmatmain = New dcommemoStockReceived
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Add Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 If RsMain Is Nothing Then RsMain = New DataTable
             End If
 
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Add Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' GetRecord(0) replaces RsMain with what the data layer returns for key 0. If that
                 ' lookup found a row, FillProperties would overwrite the caller's values and
                 ' FillRs would write that row, not the new one.
@@ -422,7 +422,7 @@ Public Class bcommemoStockReceived
                     .TrnAuto = 0
                     .ScrollID = 0
                     .TDBatchNumber = 0
-                    .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Add)
+                    .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert)
                     lgScroll = .ScrollID
                     lgBatch = .TDBatchNumber
                     ' This field is only ever appended to, so messages from earlier calls on the
@@ -453,7 +453,7 @@ Public Class bcommemoStockReceived
                     ' insert, so the debit must be inserted first.
                     .ScrollID = lgScroll
                     .TDBatchNumber = lgBatch
-                    .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Add)
+                    .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert)
                     ' DrAmt is reported for the credit line too; it equals crAmt because Pass
                     ' sends the same amount for both.
                     VoucherGenMsg &= String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0265"), .TrnAuto, DrAmt) & "|"
@@ -489,7 +489,7 @@ Public Class bcommemoStockReceived
                     .Balance += pAmt
                     ' On this path the increments start from whatever the object holds after the
                     ' failed lookup.
-                    .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Add)
+                    .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert)
                 End If
             End With
             Return True

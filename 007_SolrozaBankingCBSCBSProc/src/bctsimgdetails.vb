@@ -126,7 +126,7 @@ Public Class bctsimgdetails
             lData = New dctsimgdetails
             ' Insert mode, or nothing loaded yet, builds a fresh row; otherwise the row last
             ' loaded is overwritten in place.
-            If rsMain Is Nothing OrElse UpdateMode = DataUpdateEnum.InsertData Then
+            If rsMain Is Nothing OrElse UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' Fetches key -1 only to take the data layer's table, replacing the blank one
                 ' above; the row added next uses its columns and is the one saved.

@@ -325,7 +325,7 @@ Public Class biNPAAcMaster
             Dim objData As New CBSData.diNPAAcMaster
             ' An update needs a table that was loaded earlier. Adding, or having nothing loaded,
             ' starts again from a fresh fetch.
-            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.AddNewRecord Then
+            If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' Fetching number 0 supplies the table's columns for the new row. GetRecord
                 ' assigns rsMain, so the DataTable created on the previous line is replaced. If
@@ -335,7 +335,7 @@ Public Class biNPAAcMaster
             End If
             ' In update mode no row is added, so row 0 of the loaded table is the one changed. If
             ' that table is empty, FillRs fails and the error is rethrown.
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.AddNewRecord Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' Add a new record
                 Dim rowNew As DataRow = rsMain.NewRow()
                 rsMain.Rows.Add(rowNew)

@@ -243,12 +243,12 @@ Public Class biNPAINTIndicator
         objSaving = New Solroza.Banking.CBS.CBSData.diNPAIntIndicator
         Try
             objSaving = New Solroza.Banking.CBS.CBSData.diNPAIntIndicator
-            If UpdateMode = DataUpdateEnum.CorrectionMode Then
+            If UpdateMode = DataUpdateEnum.Update Then
                 If rsMain Is Nothing Then
                     rsMain = New DataTable
                 End If
             End If
-            If UpdateMode = DataUpdateEnum.CorrectionMode Then
+            If UpdateMode = DataUpdateEnum.Update Then
                 ' Nothing passed for the Short parameter arrives as 0.
                 GetRecord(Nothing)
                 DR = rsMain.NewRow
@@ -266,7 +266,7 @@ Public Class biNPAINTIndicator
             ' Re-reads the properties from the row just written, so they match what was passed to
             ' the data layer.
             FillProperties()
-            If UpdateMode = DataUpdateEnum.CorrectionMode Then
+            If UpdateMode = DataUpdateEnum.Update Then
                 If CorrectedBranchCode = 0 Then
                     CorrectedBranchCode = 9999
                 End If

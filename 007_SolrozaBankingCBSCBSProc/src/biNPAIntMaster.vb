@@ -69,14 +69,14 @@ Public Class biNPAIntMaster
             objDbLog = New diNPAIntMaster()
             ' Or does not short-circuit, but neither test here depends on the other, so evaluating
             ' both is harmless.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.NewRecord Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' A new record reloads rsMain with key 0 so that NewRow gets the table's columns.
                 ' FillRs writes Rows(0), so the added row is the one saved only when key 0 returns
                 ' no rows.
                 GetRecord(0)
             End If
-            If UpdateMode = DataUpdateEnum.NewRecord Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 drM = rsMain.NewRow
                 rsMain.Rows.Add(drM)
             End If

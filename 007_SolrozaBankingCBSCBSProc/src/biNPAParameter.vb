@@ -489,7 +489,7 @@ Public Class biNPAParameter
 
 
             ' In Add mode there are no old values to compare, so RecordChanges is skipped.
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Add Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 Dim rw As DataRow
                 rw = rsMain.NewRow
                 rsMain.Rows.Add(rw)
@@ -510,7 +510,7 @@ Public Class biNPAParameter
             ' This entry is written only in Add mode; updates are logged per field by
             ' RecordChanges. The description has no space before the number, so an Auto of 17
             ' gives "New NPA Parameter17".
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Add Then ADDChangeHistory(9999, "iNPAParameter", "Auto", Auto_Renamed, "New NPA Parameter" & Auto_Renamed, Auto_Renamed, 0, Operator_Renamed, Operator_Renamed, , CorrectedNode, Auto_Renamed)
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then ADDChangeHistory(9999, "iNPAParameter", "Auto", Auto_Renamed, "New NPA Parameter" & Auto_Renamed, Auto_Renamed, 0, Operator_Renamed, Operator_Renamed, , CorrectedNode, Auto_Renamed)
 
         Catch ex As Exception
             Throw VSTLError(ex, "InsertUpdateRecord", "NPAParameter")

@@ -126,11 +126,11 @@ Public Class biNPAReason
     Dim ret As Boolean
             ' This follows the same order as the provision class. GetRecord(0) loads the columns
             ' before NewRow, and a modify writes into row 0 of the last loaded table.
-            If (rsMain Is Nothing) Or (UpdateMode = EnumClass.DataUpdateEnum.updInsert) Then
+            If (rsMain Is Nothing) Or (UpdateMode = EnumClass.DataUpdateEnum.InsertUpdate) Then
                 rsMain = New DataTable
     GetRecord(0)
             End If
-    If UpdateMode = EnumClass.DataUpdateEnum.updInsert Then
+    If UpdateMode = EnumClass.DataUpdateEnum.InsertUpdate Then
         Dim dr As DataRow
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)

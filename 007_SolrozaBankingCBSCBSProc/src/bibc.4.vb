@@ -208,12 +208,12 @@ Partial Public Class bibc
 
             ' For an insert, the lookup on the current key supplies the table layout. A blank row
             ' is appended for FillRs to fill.
-            If UpdateMode = EnumClass.DataUpdateEnum.InsertData Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 rsMain = rs.GetRecord(BranchCode, ibctype, ibcnumber, ibcyear, Nothing)
                 rsMain.Rows.Add(rsMain.NewRow())
             End If
 
-            If UpdateMode = EnumClass.DataUpdateEnum.InsertData Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 mBillsControl.GetRecord(ibctype)
                 ' A number is taken only when a branch control row exists for this base type and
                 ' calling code. Otherwise lamount stays 0 and the insert is refused below.
@@ -227,7 +227,7 @@ Partial Public Class bibc
                         ' The running number is stored in the branch control record before the
                         ' bill row itself is written. If this update returns False, the bill row
                         ' is not saved.
-                        Result = mBillsControlBranch.InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateData)
+                        Result = mBillsControlBranch.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                     End With
                 End If
 
@@ -323,7 +323,7 @@ Partial Public Class bibc
 
             rs = Nothing
 
-            If Result = True AndAlso UpdateMode = EnumClass.DataUpdateEnum.InsertData Then
+            If Result = True AndAlso UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' Reads the number back from the first row. For an insert this is the row added
                 ' above, provided the key lookup returned no rows.
                 ibcnumber = rsMain.Rows(0)("ibcnumber")

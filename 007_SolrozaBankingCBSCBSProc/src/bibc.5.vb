@@ -342,7 +342,7 @@ Partial Public Class bibc
                         ' batch number the previous insert returned.
                         .ScrollId = mIBCScrollID
                         .TDBatchNumber = mIBCBatchNumber
-                        If .InsertUpdateRecord(DataUpdateEnum.InsertOnly) Then
+                        If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                             mIBCScrollID = .ScrollId
                             mIBCBatchNumber = .TDBatchNumber
                         Else

@@ -331,7 +331,7 @@ Partial Public Class bibc
                 .recsupervisor = Supervisor
                 .recoperator = Operator_Renamed
                 .recnode = nodenumber
-                .receiveauthorised = EnumClass.YNEnum.Yes
+                .receiveauthorised = EnumClass.YesNoEnum.Yes
 
                 If .fMarkOBCAsRecOnIBCRealise(recbranch, pOBCBillType, pOBCNo, pOBCYear) Then
                     Return True

@@ -44,14 +44,14 @@ Partial Public Class bibc
                     .BranchCode = BranchCode
                     .ScrollID = OutScrollID
                     .TDBatchNumber = OutTDTBatchNumber
-                    If pDebitAcNo > 0 Then .InsertUpdateRecord(EnumClass.DataUpdateEnum.enmInsert)
+                    If pDebitAcNo > 0 Then .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                     ' The same record object is reused for the credit leg, so it keeps the amount,
                     ' date, particulars and other fields set above, and only the account and
                     ' nature change. The debit must be inserted before these two lines overwrite
                     ' them.
                     .AcNo = OutAcno
                     .CrDr = EnumClass.TransactionNatureEnum.enmTrnNatureCredit
-                    .InsertUpdateRecord(EnumClass.DataUpdateEnum.enmInsert)
+                    .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                 End With
             End If
         Catch ex As Exception

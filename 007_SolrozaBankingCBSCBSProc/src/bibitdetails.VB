@@ -189,7 +189,7 @@ End Property
        Dim Newrow As DataRow
        Try
            ObjIbitData = New dIBITDetails
-           If UpdateMode = DataUpdateEnum.AddMode Then
+           If UpdateMode = DataUpdateEnum.Insert Then
                rsMain = New DataTable
                GetRecord(0)
                Newrow = rsMain.NewRow

@@ -1618,11 +1618,11 @@ Public Class bicc
 
             ' A zero key returns the table's columns with no rows. That gives an empty row
             ' with the right schema to fill for a new booking.
-            If UpdateMode = EnumClass.DataUpdateEnum.NewDataMode Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 rsMain = pOCC.GetRecord(0, 0, 0, 0, Nothing)
                 rsMain.Rows.Add(rsMain.NewRow)
             End If
-            If UpdateMode = EnumClass.DataUpdateEnum.NewDataMode Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 mBillsControl.GetRecord(Me.iccType)
                 ' A new ICC number is taken only when a branch bills control matches the base
                 ' type and the calling code of the bill type.
@@ -1635,7 +1635,7 @@ Public Class bicc
                         mBillsControlBranch.BaseType = mBillsControl.BaseType
                         mBillsControlBranch.callingCode = mBillsControl.callingCode
                         mBillsControlBranch.lastrunningNo = NewNumber
-                        varResult = mBillsControlBranch.InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateDataMode)
+                        varResult = mBillsControlBranch.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                     End With
                 End If
                 ' NewNumber stays 0 when no branch control matches or when allocation returns
@@ -2733,7 +2733,7 @@ EndP:
                     .OperationType = 7
                     .mOrgBranchCode = Me.BranchCode
                     ' SaveAll runs only after a successful insert.
-                    If .InsertUpdateRecord(EnumClass.DataUpdateEnum.NewDataMode) Then
+                    If .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert) Then
                         .SaveAll()
                         Return True
                     Else

@@ -611,7 +611,7 @@ Public Class binsurancecontrol
             ' Insert always reloads through GetRecord. The table it returns brings the column
             ' schema that NewRow and FillRs depend on. A bare New DataTable has no columns, so
             ' every Item assignment in FillRs would fail.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.enuInsert Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 Me.GetRecord(Me.InsuranceType)
             End If
@@ -620,7 +620,7 @@ Public Class binsurancecontrol
             ' rsMain must already hold the record from an earlier successful GetRecord. rsMain
             ' starts as an empty table, not Nothing, so the reload above does not run for an
             ' update.
-            If UpdateMode = DataUpdateEnum.enuInsert Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 dr = rsMain.NewRow()
                 rsMain.Rows.Add(dr)
             Else
@@ -630,7 +630,7 @@ Public Class binsurancecontrol
             ' RecordChanges must run before FillRs. It compares the stored values still in row 0
             ' with the new property values. Once FillRs has copied the properties into the row,
             ' both sides are equal and no change entry would be written.
-            If UpdateMode = DataUpdateEnum.enuUpdate Then
+            If UpdateMode = DataUpdateEnum.Update Then
                 Call RecordChanges()
             End If
 
@@ -645,7 +645,7 @@ Public Class binsurancecontrol
             ' stands once the data layer has handled it.
             Call FillProperties()
             'ADD CHANGE HISTORY
-            If UpdateMode = DataUpdateEnum.enuInsert Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' An insert is logged as a single entry naming the new InsuranceType rather than
                 ' one entry per field. Per-field old/new entries are written only on the update
                 ' path through RecordChanges. CorrectedOpr fills both operator slots here, as it

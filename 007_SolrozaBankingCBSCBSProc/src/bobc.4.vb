@@ -379,13 +379,13 @@ Partial Public Class bobc
             ' GetRecord is called here only to fill rsMain with a table that has the bill's
             ' columns. Its return value is not checked. A blank row is then added for FillRs to
             ' fill.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.enuInsertMode Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 GetRecord(BranchCode, BaseType, Number, OBCYear)
                 dr = rsMain.NewRow()
                 rsMain.Rows.Add(dr)
             End If
 
-            If UpdateMode = DataUpdateEnum.enuInsertMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 If mBillsControlBranch.GetRecord(BranchCode, BillCtrlType) = True Then
                     ' The branch counter is updated with the new number before the bill itself is
                     ' saved.
@@ -394,7 +394,7 @@ Partial Public Class bobc
                     With mBillsControl
                         mBillsControlBranch.BaseType = mBillsControl.BaseType
                         mBillsControlBranch.callingCode = mBillsControl.callingCode
-                        blnFlag = mBillsControlBranch.InsertUpdateRecord(DataUpdateEnum.enuUpdateMode)
+                        blnFlag = mBillsControlBranch.InsertUpdateRecord(DataUpdateEnum.Update)
                     End With
                 End If
                 ' A CheckNo of 0 means no number was issued, either because the branch control
@@ -460,7 +460,7 @@ Partial Public Class bobc
 
             If blnFlag = True Then
 
-                If UpdateMode = DataUpdateEnum.enuInsertMode Then
+                If UpdateMode = DataUpdateEnum.Insert Then
                     ' In insert mode, Number is read back from ObcNo in the first row after the
                     ' save.
                     Number = rsMain.Rows(0).Item("ObcNo")

@@ -105,7 +105,7 @@ Partial Public Class bobc
             With objbLimit
                 If .GetRecord(pAcNo, lBaseType, pBranchCode) Then
                     .usedlimit += pPurchaseAmt
-                    fUpdateBPBDLimit = .InsertUpdateRecord(EnumClass.DataUpdateEnum.DataUpdate)
+                    fUpdateBPBDLimit = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                 Else
                     '*** To handle BILLS NOT using Limits
                     fUpdateBPBDLimit = True

@@ -561,7 +561,7 @@ Partial Public Class bocc
         Try
             fValidateForBaseType1 = True
 
-            If sendtoselfbranch = EnumClass.YesOrNo.Yes Then
+            If sendtoselfbranch = EnumClass.YesNoEnum.Yes Then
 
                 If sendbankcode <= 0 Then
 

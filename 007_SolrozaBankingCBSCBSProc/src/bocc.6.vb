@@ -79,12 +79,12 @@ Partial Public Class bocc
                                 ' The forward booking copies the clearing entry only after it has
                                 ' passed validation.
                                 setForwardBookObjectValue(lForw, lTran, CDate(reminderdate))
-                                lForw.InsertUpdateRecord(DataUpdateEnum.Add)
+                                lForw.InsertUpdateRecord(DataUpdateEnum.Insert)
                             Else
-                                .InsertUpdateRecord(DataUpdateEnum.Add)
+                                .InsertUpdateRecord(DataUpdateEnum.Insert)
                             End If
                         Else
-                            .InsertUpdateRecord(DataUpdateEnum.Add)
+                            .InsertUpdateRecord(DataUpdateEnum.Insert)
                         End If
                     Else
                         fCreateClearingTransaction = False
@@ -147,7 +147,7 @@ Partial Public Class bocc
                 .OperationType = OCCOBCReceiveOperations.OCCRECAdd
                 If pAddToDatabase = True Then
                     If .IsValid Then
-                        fCreateReceiveTransaction = .InsertUpdateRecord(DataUpdateEnum.Add)
+                        fCreateReceiveTransaction = .InsertUpdateRecord(DataUpdateEnum.Insert)
                     Else
                         fCreateReceiveTransaction = False
                     End If

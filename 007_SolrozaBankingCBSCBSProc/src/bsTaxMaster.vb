@@ -130,8 +130,8 @@ Public Class bsTaxMaster
         Try
             ' FillRs and FillProperties use Rows(0), so a new record is written into the added row
             ' only when GetRecord(0) returns no rows.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.NewData Then GetRecord(0)
-            If UpdateMode = DataUpdateEnum.NewData Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then GetRecord(0)
+            If UpdateMode = DataUpdateEnum.Insert Then
                 dr = rsMain.NewRow()
                 rsMain.Rows.Add(dr)
             Else
@@ -145,7 +145,7 @@ Public Class bsTaxMaster
             ' Reloads the properties from the saved row, so the history entry below uses the Code
             ' as the data layer left it.
             FillProperties()
-            If UpdateMode = DataUpdateEnum.NewData Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 Call ADDChangeHistory(9999, "STaxMaster", "Code", Code, "New STax Code " & Code, Code, 0, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, Code, 0, Nothing, Nothing, 0)
             End If
         Catch ex As Exception

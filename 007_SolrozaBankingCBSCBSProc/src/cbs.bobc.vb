@@ -296,7 +296,7 @@ Partial Public Class bobc
                 .Particulars = "Amortisation of Int. on OCC " & BillCtrlType & "/" & Number & "/" & OBCYear & " Period : " & pFromDt & " - " & pToDt & " Days : " & DateDiff(DateInterval.Day, pFromDt, pToDt)
             End With
 
-            AddDataToAmortiseTable = AmortISE_INT.InsertUpdateRecord(EnumClass.DataUpdateEnum.Adding)
+            AddDataToAmortiseTable = AmortISE_INT.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
 
         Catch ex As Exception
             Throw VSTLError(ex, "AddDataToAmortiseTable", g_modName)

@@ -307,7 +307,7 @@ Public Class bSimpleInterestMaster
         Try
             objData = New dSimpleInterestMaster
             'Updating Main table
-            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.NewDataMode Then
+            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' Reloads rsMain through the data class so the new row gets that table's columns.
                 ' Auto is passed to a ByRef Int16 parameter, so Option Strict Off converts it
                 ' here.
@@ -488,7 +488,7 @@ Public Class bsocietyResolution
     Public Function InsertUpdateRecord(ByVal UpdateMode As EnumClass.DataUpdateEnum) As Boolean
         Try
             If IsNothing(rsMain) Then rsMain = New DataTable
-            If UpdateMode = EnumClass.DataUpdateEnum.NewDataMode Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' The string "0" is passed as the code, only to get the table's columns into
                 ' rsMain. ErrorStr may be set here even when the save then succeeds.
                 GetRecord(0)

@@ -275,14 +275,14 @@ Public Class bSecurityNature
         Try
             objSecurityNature = New dSecurityNature
 
-            If (rsMain Is Nothing) Or (UpdateMode = Enums.EnumClass.DataUpdateEnum.conAdd) Then
+            If (rsMain Is Nothing) Or (UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert) Then
                 ' This reloads rsMain for key 0 so that an add always works on a freshly fetched
                 ' table. The new row is added to that table, not to whatever record was loaded
                 ' before.
                 Call GetRecord(0)
             End If
 
-            If UpdateMode = Enums.EnumClass.DataUpdateEnum.conAdd Then
+            If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' The new row is added before FillRs, so FillRs writes into the row that is going
                 ' to be inserted.
                 dr = rsMain.NewRow()
@@ -332,7 +332,7 @@ Public Class bSecurityNature
                 ErrorStr = "Please Enter DisplayCode"
             End If
 
-            If intAddEdit = Enums.EnumClass.AcAddEditEnum.conAdd Then
+            If intAddEdit = Enums.EnumClass.AcAddEditEnum.Add Then
                 ' In add mode any existing record with the same code is a duplicate.
                 If dbdSecurityNature.CheckDuplicate(Me.Code) Then
                     IsValid = False
@@ -341,7 +341,7 @@ Public Class bSecurityNature
             End If
 
             'For edit mode also duplicate key can not be entered
-            If intAddEdit = Enums.EnumClass.AcAddEditEnum.conEdit Then
+            If intAddEdit = Enums.EnumClass.AcAddEditEnum.Modify Then
                 ' In edit mode the duplicate check runs only when the code has changed, so a
                 ' record can be saved again under its own code without clashing with itself.
                 If OldCode <> Me.Code Then
@@ -579,7 +579,7 @@ Public Class bSecuritySubdetails
         Try
             objInsertUpdate = New dSecuritySubDetails
 
-            If (rsMain Is Nothing) Or (UpdateMode = Enums.EnumClass.DataUpdateEnum.conAdd) Then
+            If (rsMain Is Nothing) Or (UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert) Then
                 ' This reloads rsMain for security 0, serial 0, and as a side effect also replaces
                 ' GoldSubDetailsList with the list for security 0.
                 Call GetRecord(0, 0)

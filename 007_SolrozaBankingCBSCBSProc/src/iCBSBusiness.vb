@@ -300,8 +300,8 @@ Public Class bUserForgetPassword
             ErrorStr = ""
             ' In update mode, rsMain must still hold the row from an earlier GetRecord. On an
             ' empty table, FillRs writes nothing and the data layer gets a table with no rows.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.InsertDataMode Then rsMain = New DataTable
-            If UpdateMode = DataUpdateEnum.InsertDataMode Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then rsMain = New DataTable
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' Insert relies on code 0 matching no row. GetRecord(0) then only swaps in the
                 ' data layer's table, and the blank row added next becomes Rows(0), the row FillRs
                 ' writes. If a row did match, its values would be loaded over the properties the
@@ -576,19 +576,19 @@ Partial Public Class bUserTransferMst
         Try
             objDUserTransferMst = New dUserTransferMst
 
-            If (UpdateMode = Enums.EnumClass.DataUpdateEnum.InsertDataMode) Then
+            If (UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert) Then
                 If rsMain Is Nothing Then
                     rsMain = New DataTable
                 End If
             End If
-            If (UpdateMode = Enums.EnumClass.DataUpdateEnum.InsertDataMode) Then
+            If (UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert) Then
                 ' As with the forgotten-password insert, this relies on (0, 0) matching no row, so
                 ' that rsMain becomes the data layer's empty table. If the data layer gives
                 ' Nothing, NewRow below fails and the error is rethrown through VSTLError.
                 GetRecord(0, 0)
             End If
 
-            If (UpdateMode = Enums.EnumClass.DataUpdateEnum.InsertDataMode) Then
+            If (UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert) Then
                 rsTemp = rsMain.NewRow
                 rsMain.Rows.Add(rsTemp)
             Else

@@ -144,11 +144,11 @@ Partial Public Class uCleringTransactions
             objLoan = New bLoanDetails
             If objTrnLoan.GetRecord(ValueDate, ValueAuto, BranchCode) Then
                 objTrnLoan.Status = 1
-                If objTrnLoan.InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateRecord) Then
+                If objTrnLoan.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update) Then
                     If objLoan.GetRecord(AcNo) Then
                         objLoan.DueCharges = objLoan.DueCharges + ReturnCharges
                         ' Returns False when any of the three lookups or updates fails.
-                        LoanReturnEffects = objLoan.InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateRecord)
+                        LoanReturnEffects = objLoan.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                     End If
                 End If
             End If

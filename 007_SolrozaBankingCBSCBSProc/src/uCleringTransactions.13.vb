@@ -135,7 +135,7 @@ Partial Public Class uCleringTransactions
 
                         ' This update and save run for every record found, whatever the bank
                         ' nature.
-                        .InsertUpdateRecord(EnumClass.DataUpdateEnum.Update_Record)
+                        .InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                         .SaveAll()
 
                         ' The master is marked as remitted only when the remittance fields were
@@ -181,7 +181,7 @@ Partial Public Class uCleringTransactions
 
                     'Find The CollectBill For This on the Basis of branchCode and Bill Number
                     If .GetRecord(arrParts(1), arrParts(0), True, False) Then
-                        .InsertUpdateRecord(EnumClass.DataUpdateEnum.Update_Record)
+                        .InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                         .SaveAll()
                     End If
                 End With

@@ -611,7 +611,7 @@ Partial Public Class uCleringTransactions
                 objTrnClgDetails.ReturnIndicator = 1
                 objTrnClgDetails.ReturnCharges = ReturnCharges
                 objTrnClgDetails.CreditDate = WorkingDate
-                UpdateTrnClgDetails = objTrnClgDetails.InsertUpdateRecord(DataUpdateEnum.UpdateValuesAfterNarration)
+                UpdateTrnClgDetails = objTrnClgDetails.InsertUpdateRecord(DataUpdateEnum.Update)
             End If
 
         Catch ex As Exception

@@ -202,12 +202,12 @@ Partial Public Class uCleringTransactions
             objTrans = New dClearingTransactions
             ' Insert always starts from a new table. Update reuses the table and row loaded by
             ' GetRecord.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.InsertMode Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable()
             End If
 
 
-            If UpdateMode = DataUpdateEnum.InsertMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
 
                 WorkingDate = FetchWorkingDate((BranchCode))
                 ' With no working date, nothing is written and ErrorStr carries the message for

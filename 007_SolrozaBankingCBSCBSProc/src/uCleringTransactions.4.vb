@@ -256,7 +256,7 @@ Partial Public Class uCleringTransactions
                             isValidGeneral = False
                             ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource2, "Msg0247") & "|"
                         Else
-                            mvarUtilServiceTypeDescr = gStatisticsDescr(Enums.EnumClass.spStatictics.utilityBills, Me.UtilServiceType)
+                            mvarUtilServiceTypeDescr = gStatisticsDescr(Enums.iEnumClass.spStatictics.utilityBills, Me.UtilServiceType)
                         End If
 
                     End If

@@ -142,7 +142,7 @@ Partial Public Class uCleringTransactions
                             dtbTo = Nothing
                         End If
 
-                        If objTo.InsertUpdateRecord(DataUpdateEnum.InsertRecord) Then
+                        If objTo.InsertUpdateRecord(DataUpdateEnum.Insert) Then
                             rtnVal = True
                             If objDlyPost.Accounts.BaseType = BaseTypeEnum.Loans Then
                                 ' UpdateTrnLoanDetails needs the auto number and value date of the
@@ -159,7 +159,7 @@ Partial Public Class uCleringTransactions
                             If ObjTrnClgMultipleCrColl.Item(i).GetRecord(ObjTrnClgMultipleCrColl.Item(i).Auto_Renamed, ObjTrnClgMultipleCrColl.Item(i).TrnDate, ObjTrnClgMultipleCrColl.Item(i).BranchCode, ObjTrnClgMultipleCrColl.Item(i).CreditID) Then
                                 ObjTrnClgMultipleCrColl.Item(i).ValueAuto = objDlyPost.Auto_Renamed
                                 ObjTrnClgMultipleCrColl.Item(i).ValueDate = objDlyPost.TrnDate
-                                rtnVal = ObjTrnClgMultipleCrColl.Item(i).InsertUpdateRecord(DataUpdateEnum.UpdateRecord)
+                                rtnVal = ObjTrnClgMultipleCrColl.Item(i).InsertUpdateRecord(DataUpdateEnum.Update)
                                 ' A failure here returns at once, leaving earlier items posted.
                                 If rtnVal = False Then
                                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource2, "Msg0271") & "|"

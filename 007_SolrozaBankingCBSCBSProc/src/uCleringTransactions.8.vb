@@ -208,7 +208,7 @@ Partial Public Class uCleringTransactions
                         End If
                     End If
 
-                    If InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Updation) Then
+                    If InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update) Then
 
                         ' This runs only when the BankShortName app setting equals "MHC", ignoring
                         ' case. It marks the matching salary-due loan payment credit row with
@@ -382,7 +382,7 @@ LABBEL:
                                     .ReturnNode = EntryNode
                                     .ReturnReason = ReasonCode
 
-                                    .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Updation)
+                                    .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update)
 
                                 End If
                             End With
@@ -417,7 +417,7 @@ LABBEL:
                                     .OperationType = Enums.EnumClass.OCCOBCReceiveOperations.ReturnCCBC
                                     .ReturnCode = ReasonCode
                                     .returned = 1
-                                    .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Updation)
+                                    .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update)
                                     .SaveAll()
                                 End If
                             End With
@@ -463,7 +463,7 @@ LABBEL:
                         .PostagePattern = PostageReturnPattern
                         .PostageSubPattern = PostageReturnSubPattern
                         .ReturnPostage = vrPostageChargesReceivable
-                        .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insertion)
+                        .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert)
                     End With
 
                     Call New CBSData.dCustomerAlerts().GenerateOutwardClgReturnAlerts(ChequeNumber, Amount, AcNo, AuthorisationNode, Supervisor)

@@ -145,7 +145,7 @@ Partial Public Class uCleringTransactions
 
                     ' Stops on the first failed insert and returns False. Entries already added
                     ' for earlier credits are left in place.
-                    If .InsertUpdateRecord(DataUpdateEnum.Add) Then
+                    If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                     Else
                         DailyInsForPartyDrClgAmt_Return = False
                         Exit For
@@ -274,7 +274,7 @@ Partial Public Class uCleringTransactions
 
                     .DenominationFlag = 1
                     .TrnProcessType = TransProcessEnum.GeneralTransaction
-                    If .InsertUpdateRecord(DataUpdateEnum.Add) Then ' 05-Sep-2002
+                    If .InsertUpdateRecord(DataUpdateEnum.Insert) Then ' 05-Sep-2002
                     Else
                         DailyInsForPartyDrChgAmt_Return = False
                         Exit For
@@ -300,7 +300,7 @@ Partial Public Class uCleringTransactions
                         .SystemGenerated = 1
                         .TrnProcessType = TransProcessEnum.GeneralTransaction
 
-                        If .InsertUpdateRecord(DataUpdateEnum.Add) Then ' 05 Oct 2003
+                        If .InsertUpdateRecord(DataUpdateEnum.Insert) Then ' 05 Oct 2003
                         Else
                             DailyInsForPartyDrChgAmt_Return = False
                             Exit For
@@ -318,7 +318,7 @@ Partial Public Class uCleringTransactions
                 ' Written once per credit, after both legs. It uses the party account, the cheque
                 ' amount and the party debit's auto number.
                 If ServiceTaxVouchInfo <> "" Then
-                    ApplyServiceTaxLog(DataUpdateEnum.Add, mvarBranchCode, dOldTaxAmt, currentBankCharges, tblAuto, AuthuDate, EntryNode, Operator_Renamed)
+                    ApplyServiceTaxLog(DataUpdateEnum.Insert, mvarBranchCode, dOldTaxAmt, currentBankCharges, tblAuto, AuthuDate, EntryNode, Operator_Renamed)
                 End If
             Next m
 
@@ -414,7 +414,7 @@ Partial Public Class uCleringTransactions
                         .ClearingDetails.BranchCode = BranchCode
                         .ClearingDetails.ClearingType = ClgType
                         .ValueDate = .TrnDate
-                        If .InsertUpdateRecord(DataUpdateEnum.Add) Then
+                        If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                         Else
                             DailyInsForGLCrTotalClgAmt_Return = False
                             Exit Function
@@ -466,7 +466,7 @@ Partial Public Class uCleringTransactions
                 .DenominationFlag = BooleanDataEnum.BooleanTrue
                 .TrnProcessType = TransProcessEnum.GeneralTransaction
 
-                If .InsertUpdateRecord(DataUpdateEnum.Add) Then
+                If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                 Else
                     DailyInsForPLCrTotalChgAmt_Return = False
                     Exit Function

@@ -39,12 +39,12 @@ Partial Public Class uDailyTransactions
                         ' Read before the insert and the GetRecord reload, so the TDS check below
                         ' uses the amount the caller set, whatever those calls do to the object.
                         Dim TDSAmount As Decimal = .TDSAmount
-                        bRetStatus = .InsertUpdateRecord(DataUpdateEnum.InsertData)
+                        bRetStatus = .InsertUpdateRecord(DataUpdateEnum.Insert)
 
                         If bRetStatus = False Then
                             ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0163") & "|"
                         Else
-                            If UpdateMode = DataUpdateEnum.InsertData Then
+                            If UpdateMode = DataUpdateEnum.Insert Then
                                 OthPayDrAuto = Auto_Renamed
                                 If .GetRecord(Auto_Renamed, TrnDate, BranchCode) Then
                                     ' AcNo is saved here and put back after the TDS voucher is
@@ -133,13 +133,13 @@ Partial Public Class uDailyTransactions
                     ' GovtDetailsObj. For TransAuthorised these are not set in this method, so the
                     ' caller must fill them.
                     .ChallanNo = .GetNextChallanNo(.Acno, .TrnDate, .BranchCode)
-                    bRetStatus = .InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                    bRetStatus = .InsertUpdateRecord(DataUpdateEnum.Update)
                 End With
             ElseIf TrnProcessType = TransProcessEnum.TransDeleted Then
                 With GovtDetailsObj
                     ' A deletion clears Valid and updates the row; the row is not removed.
                     .Valid = 0
-                    bRetStatus = .InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                    bRetStatus = .InsertUpdateRecord(DataUpdateEnum.Update)
                 End With
             End If
             ' Cleared so the next call starts from a new object. Callers must set the details
@@ -279,7 +279,7 @@ Partial Public Class uDailyTransactions
                             ' the update runs.
                             .UsedPages = .UsedPages + 1
                             If .MarkPaid(ChequeNumber) = True Then
-                                bRetStatus = .InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                                bRetStatus = .InsertUpdateRecord(DataUpdateEnum.Update)
                                 If bRetStatus = False Then
                                     ' Thrown inside the Try, so the Catch below ends the method
                                     ' and no paid record is written.
@@ -296,7 +296,7 @@ Partial Public Class uDailyTransactions
                                         .ChequeNo = ChequeNumber
                                         .Amount = Amount
                                         .PaidDate = TrnDate
-                                        .InsertUpdateRecord(DataUpdateEnum.InsertData)
+                                        .InsertUpdateRecord(DataUpdateEnum.Insert)
                                     End With
                                 End If
                             End If
@@ -312,7 +312,7 @@ Partial Public Class uDailyTransactions
                         If .GetRecordForMarking(BranchCode, ChequeNumber, ChequeAlpha) Then
                             ChequeSeries = .Series
                             If .MarkPaid(ChequeNumber) Then
-                                bRetStatus = .InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                                bRetStatus = .InsertUpdateRecord(DataUpdateEnum.Update)
                                 If bRetStatus Then
                                     ChequePaidObj = New bChequePaid
                                     ChequePaidObj.Acno = AcNo
@@ -320,7 +320,7 @@ Partial Public Class uDailyTransactions
                                     ChequePaidObj.ChequeNo = ChequeNumber
                                     ChequePaidObj.Amount = Amount
                                     ChequePaidObj.PaidDate = TrnDate
-                                    bRetStatus = ChequePaidObj.InsertUpdateRecord(DataUpdateEnum.InsertData)
+                                    bRetStatus = ChequePaidObj.InsertUpdateRecord(DataUpdateEnum.Insert)
                                 End If
                             End If
                         End If

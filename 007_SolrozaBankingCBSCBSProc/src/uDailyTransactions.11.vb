@@ -299,7 +299,7 @@ Partial Public Class uDailyTransactions
                         .Status = .Ind
                     End If
 
-                    If UpdateMode = DataUpdateEnum.Modify Then
+                    If UpdateMode = DataUpdateEnum.Update Then
                         If TrnProcessType = TransProcessEnum.Supervisor Then
                             .Authorised = AuthorizedAll
                             .RespondSupervisor = mSupervisor
@@ -322,7 +322,7 @@ Partial Public Class uDailyTransactions
 
                     ' Clearing charges are always written with Modify whatever UpdateMode
                     ' says, so the IBIT record must already exist.
-                    i = .InsertUpdateRecord(DataUpdateEnum.Modify)
+                    i = .InsertUpdateRecord(DataUpdateEnum.Update)
                 End If
 
                 If (VoucherType = VoucherTypesEnum.DemandDraft) Then
@@ -337,7 +337,7 @@ Partial Public Class uDailyTransactions
                         .TrnType = TrnType
                     End If
 
-                    If (UpdateMode = DataUpdateEnum.Save) Then
+                    If (UpdateMode = DataUpdateEnum.Insert) Then
                         .Authorised = NonAuthorized
                         ' Ind and Status follow the nature code: 2 when CrDr is below 4,
                         ' otherwise 1.
@@ -363,7 +363,7 @@ Partial Public Class uDailyTransactions
                         .CurrencyRate = mvarCurrencyRate
                     End If
 
-                    If UpdateMode = DataUpdateEnum.Modify Then
+                    If UpdateMode = DataUpdateEnum.Update Then
                         ' Front-desk approval marks the draft authorised like a supervisor
                         ' would, and then overrides Status with FrontDesk.
                         If TrnProcessType = TransProcessEnum.Supervisor Or TrnProcessType = TransProcessEnum.FrontDesk Then
@@ -398,7 +398,7 @@ Partial Public Class uDailyTransactions
                         .Status = .Ind
                     End If
 
-                    If UpdateMode = DataUpdateEnum.Modify Then
+                    If UpdateMode = DataUpdateEnum.Update Then
 
                         If TrnProcessType = TransProcessEnum.Supervisor Or TrnProcessType = TransProcessEnum.FrontDesk Or TrnProcessType = TransProcessEnum.RefNonAuthorisation Then
                             If TrnProcessType = TransProcessEnum.Supervisor Then
@@ -457,7 +457,7 @@ Partial Public Class uDailyTransactions
                     End If
                     ' Instrument sales are likewise always written with Modify, so the record
                     ' must already exist.
-                    i = .InsertUpdateRecord(DataUpdateEnum.Modify)
+                    i = .InsertUpdateRecord(DataUpdateEnum.Update)
                 End If
 
                 If Not i Then

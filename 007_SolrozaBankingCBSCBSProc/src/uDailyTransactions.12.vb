@@ -199,7 +199,7 @@ Partial Public Class uDailyTransactions
                 End If
                 ' The utility service type description changes only when the record loads. On
                 ' failure it keeps its earlier value.
-                mvarUtilServiceTypeDesc = gStatisticsDescr(spStatictics.heUtilityCategory, .ServiceType)
+                mvarUtilServiceTypeDesc = gStatisticsDescr(Enums.iEnumClass.spStatictics.heUtilityCategory, .ServiceType)
             End With
             GetUtilityDetails = True
             Exit Function
@@ -338,7 +338,7 @@ Partial Public Class uDailyTransactions
                 End If
 
                 ' If this insert fails, nothing else is written.
-                AddNewDeposit = .InsertUpdateRecord(DataUpdateEnum.heInsert)
+                AddNewDeposit = .InsertUpdateRecord(DataUpdateEnum.Insert)
                 If AddNewDeposit = False Then
                     ErrorStr = ErrorStr & " Cannot create new deposit Record" & "|"
                     AddNewDeposit = False
@@ -383,7 +383,7 @@ Partial Public Class uDailyTransactions
                     ' marked Converted.
                     If .GetRecord(ConvFromAcNo, lngACNo, Nothing, Nothing, 0, 0) Then
                         .Status = AccStatusEnum.heConverted
-                        AddNewDeposit = .InsertUpdateRecord(DataUpdateEnum.heUpdate)
+                        AddNewDeposit = .InsertUpdateRecord(DataUpdateEnum.Update)
                         If AddNewDeposit = False Then
                             ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0243") & "|"
                         End If
@@ -406,7 +406,7 @@ Partial Public Class uDailyTransactions
                             .lngUserID = Operator_Renamed
                             .dblAcNo = AcNo
                         Next
-                        .Save(AcAddEditEnum.AcAdd)
+                        .Save(AcAddEditEnum.Add)
                     End If
                 End With
                 With Accounts.Remarks
@@ -417,7 +417,7 @@ Partial Public Class uDailyTransactions
                             .lngUserID = Operator_Renamed
                             .dblAcNo = AcNo
                         Next
-                        .Save(AcAddEditEnum.AcAdd, False)
+                        .Save(AcAddEditEnum.Add, False)
                     End If
                 End With
             End If

@@ -55,7 +55,7 @@ Partial Public Class uDailyTransactions
                 Exit Function
             End If
 
-            If UpdateMode = DataUpdateEnum.InsertMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 If (TrnProcessType = TransProcessEnum.TransAuthorisation Or TrnProcessType = TransProcessEnum.TransThroughJournals) _
                 And _
                     (mvarStatus = TransStatusEnum.UnAuthorisedStatus) Then
@@ -75,7 +75,7 @@ Partial Public Class uDailyTransactions
                 End If
             End If
 
-            If UpdateMode = DataUpdateEnum.UpdateMode Then
+            If UpdateMode = DataUpdateEnum.Update Then
                 ' And binds tighter than Or, so PostOffLine alone makes this branch post the
                 ' balance, whatever TrnProcessType is. The same grouping applies to the rejection
                 ' and deletion tests below.
@@ -174,7 +174,7 @@ Partial Public Class uDailyTransactions
                         End Select
                         ' The result of the save becomes the return value, so a failed GL write
                         ' reports False to the caller.
-                        UpdateAccountsInsertModeAuthorised = .GLPL.InsertUpdateRecord(DataUpdateEnum.UpdateMode)
+                        UpdateAccountsInsertModeAuthorised = .GLPL.InsertUpdateRecord(DataUpdateEnum.Update)
 
                     Case BaseTypeEnum.SecuredAdvances, BaseTypeEnum.StaffLoans, BaseTypeEnum.Deposits, BaseTypeEnum.LoansAndAdvances 'status can be 4 (overdraft),2 (secured advance) or 3 (staffloans sec.)
 
@@ -192,7 +192,7 @@ Partial Public Class uDailyTransactions
                                     .AccountMaster.PendingClg -= mvarAmount
                                 End If
                         End Select
-                        UpdateAccountsInsertModeAuthorised = .AccountMaster.InsertUpdateRecord(DataUpdateEnum.UpdateMode)
+                        UpdateAccountsInsertModeAuthorised = .AccountMaster.InsertUpdateRecord(DataUpdateEnum.Update)
 
                     Case BaseTypeEnum.Cash 'Not updating any balances for the cash on hand.
                         Select Case VoucherType
@@ -233,7 +233,7 @@ Partial Public Class uDailyTransactions
                                 ' is counted against the account before it is authorised.
                                 .AccountMaster.ShadowDr += mvarAmount 'should be increased for unauth voucher generation.
                         End Select
-                        UpdateAccountsInsertModeUnAuthorised = .AccountMaster.InsertUpdateRecord(DataUpdateEnum.UpdateMode)
+                        UpdateAccountsInsertModeUnAuthorised = .AccountMaster.InsertUpdateRecord(DataUpdateEnum.Update)
 
                     Case BaseTypeEnum.Cash
                         Select Case VoucherType
@@ -294,7 +294,7 @@ Partial Public Class uDailyTransactions
                                     Case TransactionNatureEnum.CashB, TransactionNatureEnum.LocalC, TransactionNatureEnum.Debit
                                         .AccountMaster.ShadowDr = .AccountMaster.ShadowDr + mvarAmount - OldTrnAmount
                                 End Select
-                                UpdateAccountsUpdateMode = .AccountMaster.InsertUpdateRecord(DataUpdateEnum.UpdateMode)
+                                UpdateAccountsUpdateMode = .AccountMaster.InsertUpdateRecord(DataUpdateEnum.Update)
                             End If
 
                         Case BaseTypeEnum.Cash
@@ -309,7 +309,7 @@ Partial Public Class uDailyTransactions
                                                 ' The deposit record is saved again when a cash
                                                 ' recovery-loan credit is edited. A failed save
                                                 ' raises Trn0245, which the Catch below rethrows.
-                                                UpdateAccountsUpdateMode = Accounts.DepositMaster.InsertUpdateRecord(DataUpdateEnum.UpdateMode)
+                                                UpdateAccountsUpdateMode = Accounts.DepositMaster.InsertUpdateRecord(DataUpdateEnum.Update)
                                                 If UpdateAccountsUpdateMode = False Then
                                                     ' Err.Raise inside the Try is caught by the handler
                                                     ' below, so callers always receive the wrapped
@@ -327,7 +327,7 @@ Partial Public Class uDailyTransactions
                                             Case VoucherTypesEnum.SBFAEmi 'emi 5+2 
                                                 If TrnProcessType = TransProcessEnum.TransAuthorisation Then
                                                     Accounts.DepositMaster.Status = 9
-                                                    UpdateAccountsUpdateMode = Accounts.DepositMaster.InsertUpdateRecord(DataUpdateEnum.UpdateMode)
+                                                    UpdateAccountsUpdateMode = Accounts.DepositMaster.InsertUpdateRecord(DataUpdateEnum.Update)
                                                 End If
 
                                         End Select
@@ -362,7 +362,7 @@ Partial Public Class uDailyTransactions
                             Case TransactionNatureEnum.CashB, TransactionNatureEnum.LocalC, TransactionNatureEnum.Debit
                                 .GLPL.ClearBalance += Amount
                         End Select
-                        UpdateAccountsUpdateModeDelete = .GLPL.InsertUpdateRecord(DataUpdateEnum.UpdateMode)
+                        UpdateAccountsUpdateModeDelete = .GLPL.InsertUpdateRecord(DataUpdateEnum.Update)
 
                     Case BaseTypeEnum.SecuredAdvances, BaseTypeEnum.StaffLoans, BaseTypeEnum.Deposits, BaseTypeEnum.LoansAndAdvances
                         Select Case CrDr
@@ -371,7 +371,7 @@ Partial Public Class uDailyTransactions
                             Case TransactionNatureEnum.CashB, TransactionNatureEnum.LocalC, TransactionNatureEnum.Debit
                                 .AccountMaster.ClearBalance += mvarAmount
                         End Select
-                        UpdateAccountsUpdateModeDelete = .AccountMaster.InsertUpdateRecord(DataUpdateEnum.UpdateMode)
+                        UpdateAccountsUpdateModeDelete = .AccountMaster.InsertUpdateRecord(DataUpdateEnum.Update)
                 End Select
 
             End With
@@ -402,7 +402,7 @@ Partial Public Class uDailyTransactions
                             Case TransactionNatureEnum.CashB, TransactionNatureEnum.LocalC, TransactionNatureEnum.Debit
                                 .GLPL.ClearBalance -= mvarAmount
                         End Select
-                        UpdateAccountsUpdateModeAutho = .GLPL.InsertUpdateRecord(DataUpdateEnum.UpdateMode)
+                        UpdateAccountsUpdateModeAutho = .GLPL.InsertUpdateRecord(DataUpdateEnum.Update)
 
                     Case BaseTypeEnum.SecuredAdvances, BaseTypeEnum.StaffLoans, BaseTypeEnum.Deposits, BaseTypeEnum.LoansAndAdvances
                         Select Case CrDr
@@ -424,7 +424,7 @@ Partial Public Class uDailyTransactions
                             Case TransactionNatureEnum.CashB, TransactionNatureEnum.LocalC, TransactionNatureEnum.Debit
                                 .AccountMaster.ClearBalance -= mvarAmount
                         End Select
-                        UpdateAccountsUpdateModeAutho = .AccountMaster.InsertUpdateRecord(DataUpdateEnum.UpdateMode)
+                        UpdateAccountsUpdateModeAutho = .AccountMaster.InsertUpdateRecord(DataUpdateEnum.Update)
                 End Select
 
 
@@ -456,7 +456,7 @@ Partial Public Class uDailyTransactions
                                 Select Case VoucherType
                                     Case VoucherTypesEnum.RecoveryLoans, VoucherTypesEnum.RecoverLoans
                                         .DepositMaster.Status = DepositMastStatusEnum.Rejected
-                                        UpdateAccountsUpdateModeReject = .DepositMaster.InsertUpdateRecord(DataUpdateEnum.UpdateMode)
+                                        UpdateAccountsUpdateModeReject = .DepositMaster.InsertUpdateRecord(DataUpdateEnum.Update)
                                         If UpdateAccountsUpdateModeReject = False Then
                                             Err.Raise(vbObjectError, _
                                                         g_modName, "Deposit Master details not saved")
@@ -505,7 +505,7 @@ Partial Public Class uDailyTransactions
                 ' A TOD entry is generated only for authorised debits in insert or update mode.
                 ' Other debit paths only update cheque details.
                 If TrnProcessType = TransProcessEnum.TransAuthorisation And mvarAuthorised = 1 _
-                    And (UpdateMode = DataUpdateEnum.InsertMode Or UpdateMode = DataUpdateEnum.UpdateMode) Then
+                    And (UpdateMode = DataUpdateEnum.Insert Or UpdateMode = DataUpdateEnum.Update) Then
                     ' The TOD entry is recorded under the supervisor when one is set and under the
                     ' operator when the supervisor is 0. CDate throws if mvarTrnDate cannot be
                     ' read as a date.
@@ -525,7 +525,7 @@ Partial Public Class uDailyTransactions
 
                 'If OB bank DD details are entered while authorising, it changes to insertmode coz ob cheque detail record is not present in chequedetail table. so it is necessary to call updatechequeentry func in insert mode.
                 If Not IsDBNull(IsChqOfConstituentBank) And CInt(IsDBNull(IsChqOfConstituentBank)) = 1 Then
-                    If UpdateMode = DataUpdateEnum.InsertMode Then UpdateTrnSplForConstBankDDChq() 'finds whether the OB DD details filled in in insertmode and that is auth from daily voucher. If cheques found, it again calls uupdatechequedetail function.
+                    If UpdateMode = DataUpdateEnum.Insert Then UpdateTrnSplForConstBankDDChq() 'finds whether the OB DD details filled in in insertmode and that is auth from daily voucher. If cheques found, it again calls uupdatechequedetail function.
                 End If
             End If 'DEBIT
 

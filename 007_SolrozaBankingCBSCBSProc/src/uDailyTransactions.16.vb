@@ -363,7 +363,7 @@ Partial Public Class uDailyTransactions
                                 End If
                                 mvarAcNo = AcNo ' self account 
                                 mvarVoucherType = VoucherTypesEnum.NARRATION
-                                mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                                mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                                 If mReturn Then
                                     If RemainAmtPayMode = 2 Then
                                         mvarParticulars = "Part of Deposit Amt. Rec. on renewal = " & mvarAmountDebitCredit
@@ -371,7 +371,7 @@ Partial Public Class uDailyTransactions
                                         mvarTrnType = 3
                                         mvarAcNo = RemainAmtAcNo
                                         mvarVoucherType = VoucherTypesEnum.NARRATION
-                                        mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                                        mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
 
                                     ElseIf RemainAmtPayMode = 3 Then
                                         ' AcNo is saved before the remittance leg and put back
@@ -394,7 +394,7 @@ Partial Public Class uDailyTransactions
                                             .Favouring = "Auto vch for Payment of Deposit Payment"
                                             .RemmiterName = "Internal Voucher"
                                         End With
-                                        mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                                        mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                                         mvarVoucherType = VoucherTypesEnum.NARRATION
                                         AcNo = lAcno
                                     End If
@@ -425,7 +425,7 @@ Partial Public Class uDailyTransactions
                                         mvarTrnType = 3
                                         mvarAcNo = RemainAmtAcNo
                                         mvarVoucherType = VoucherTypesEnum.NARRATION
-                                        mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                                        mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                                     ElseIf RemainAmtPayMode = 3 Then
                                         lAcno = AcNo
                                         mvarAcNo = mRemitNo 'Remit Gen Account          
@@ -443,7 +443,7 @@ Partial Public Class uDailyTransactions
                                             .Favouring = "Auto vch for Payment of Deposit Payment"
                                             .RemmiterName = "Internal Voucher"
                                         End With
-                                        mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                                        mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                                         mvarVoucherType = VoucherTypesEnum.NARRATION
                                         AcNo = lAcno
                                     End If
@@ -459,7 +459,7 @@ Partial Public Class uDailyTransactions
                                 mvarCrDr = 6
                                 mvarTrnType = 1
                                 mvarVoucherType = VoucherTypesEnum.NARRATION
-                                mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                                mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                             End If
                         End If
                     Else
@@ -531,14 +531,14 @@ Partial Public Class uDailyTransactions
                             mvarParticulars = "Penal Interest "
                             mvarCrDr = 6
                             mvarTrnType = 3
-                            mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                            mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
 
                             mvarAcNo = vPenalAcno
                             mvarDepositNumber = 0
                             mvarParticulars = "Penal Interest For A/c " & mSBAcno & "/" & CType(mDepositNumber, String)
                             mvarCrDr = 3
                             mvarTrnType = 3
-                            mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                            mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                             mvarAcNo = mSBAcno
                             mvarDepositNumber = mDepositNumber
                             If mPrematureFlag Then mvarParticulars = mTrnNarration
@@ -552,14 +552,14 @@ Partial Public Class uDailyTransactions
                             mvarParticulars = "Premature withdrawal penalty"
                             mvarCrDr = 6
                             mvarTrnType = 3
-                            mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                            mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
 
                             mvarAcNo = vPenalAcno
                             mvarDepositNumber = 0
                             mvarParticulars = "Premature withdrawal penalty For A/c " & mSBAcno & "/" & CType(mDepositNumber, String)
                             mvarCrDr = 3
                             mvarTrnType = 3
-                            mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                            mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                             mvarAcNo = mSBAcno
                             mvarDepositNumber = mDepositNumber
                             If mPrematureFlag Then mvarParticulars = mTrnNarration
@@ -619,7 +619,7 @@ Partial Public Class uDailyTransactions
                             mvarAcNo = IIf(mBIN = mPLNo1, mSBAcno, mBIN)
                         End If
                         mvarParticulars = "Trsf. from Int.Payable to new FD"
-                        mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                        mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                         ' Only with a separate payable GL is the matching trn type 26 line posted
                         ' on the deposit account.
                         If mBIN <> 0 And mBIN <> mPLNo1 Then
@@ -629,7 +629,7 @@ Partial Public Class uDailyTransactions
                                 mvarAcNo = mSBAcno
                                 mvarVoucherType = VoucherTypesEnum.NARRATION
                                 mvarParticulars = "Trsf. to new Deposit "
-                                mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                                mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                             End If
                         End If
 
@@ -670,7 +670,7 @@ Partial Public Class uDailyTransactions
                                 mvarAcNo = IIf(mBIN = mPLNo1, mSBAcno, mBIN)
                             End If
                             mvarParticulars = "Trsf. from Int.Payable "
-                            mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                            mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                             If mReturn = True Then
                                 If RemainAmtPayMode = 2 Then
                                     mvarCrDr = 3
@@ -681,7 +681,7 @@ Partial Public Class uDailyTransactions
                                     ' deposit number.
                                     mvarParticulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0669"), CStr(mSBAcno), CStr(mDepositNumber))
 
-                                    mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                                    mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                                 ElseIf RemainAmtPayMode = 3 Then
                                     lAcno = AcNo
                                     mvarCrDr = 3
@@ -699,7 +699,7 @@ Partial Public Class uDailyTransactions
                                         .RemmiterName = "Internal Voucher"
                                     End With
                                     If mvarAmount <> 0 Then
-                                        mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                                        mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                                     End If
                                     mvarVoucherType = VoucherTypesEnum.NARRATION
                                     AcNo = lAcno
@@ -720,7 +720,7 @@ Partial Public Class uDailyTransactions
                             mvarAcNo = mSBAcno
                             mvarVoucherType = VoucherTypesEnum.NARRATION
                             mvarParticulars = "Trsf. of Int.Application"
-                            mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                            mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                         End If
                     Else
                         ' For voucher types other than reversal, the payable debit comes first.
@@ -752,7 +752,7 @@ Partial Public Class uDailyTransactions
                                 mvarAcNo = IIf(mBIN = mPLNo1, mSBAcno, mBIN)
                             End If
                             mvarParticulars = "Trsf. from Int.Payable "
-                            mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                            mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                             If mReturn = True Then
                                 If RemainAmtPayMode = 2 Then
                                     mvarCrDr = 3
@@ -761,7 +761,7 @@ Partial Public Class uDailyTransactions
                                     mvarAcNo = RemainAmtAcNo
                                     mvarDepositNumber = 0
                                     mvarParticulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0669"), CStr(mSBAcno), CStr(mDepositNumber))
-                                    mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                                    mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                                 ElseIf RemainAmtPayMode = 3 Then
                                     lAcno = AcNo
                                     mvarCrDr = 3
@@ -779,7 +779,7 @@ Partial Public Class uDailyTransactions
                                         .RemmiterName = "Internal Voucher"
                                     End With
                                     If mvarAmount <> 0 Then
-                                        mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                                        mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                                     End If
                                     mvarVoucherType = VoucherTypesEnum.NARRATION
                                     AcNo = lAcno
@@ -813,7 +813,7 @@ Partial Public Class uDailyTransactions
                                 mvarVoucherType = VoucherTypesEnum.NARRATION
                                 mvarParticulars = GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0287")
 
-                                mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                                mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                             End If
                         Else                          'For CashPayment
                             ' In cash mode this line is posted only when a separate payable GL
@@ -830,7 +830,7 @@ Partial Public Class uDailyTransactions
                                     mvarVoucherType = VoucherTypesEnum.NARRATION
                                     mvarParticulars = GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0287")
 
-                                    mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                                    mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                                 End If
                             End If
                         End If 'Charges Recovered Transaction Entry For NetdepositRenewAmount 
@@ -905,15 +905,15 @@ Partial Public Class uDailyTransactions
                         mvarAcNo = mSBAcno
                         mvarDepositNumber = mDepositNumber
                         mvarTrnType = 3
-                        mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                        mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                     Else
                         mvarAcNo = mBIN
                         mvarTrnType = 3
-                        mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                        mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                         mvarAcNo = mSBAcno
                         mvarDepositNumber = mDepositNumber
                         mvarTrnType = 26
-                        mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                        mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                     End If
                     mvarVoucherType = lVoucherType
                 End If
@@ -939,7 +939,7 @@ Partial Public Class uDailyTransactions
                         mvarAuto = 0
                         mvarVoucherType = VoucherTypesEnum.NARRATION
                         mvarParticulars = "Interest Amount for A/c " & mSBAcno & "\" & CType(mDepositNumber, String)
-                        mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                        mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                         mvarVoucherType = lVoucherType
                     End If
 
@@ -958,7 +958,7 @@ Partial Public Class uDailyTransactions
                             mvarAuto = 0
                             mvarVoucherType = VoucherTypesEnum.NARRATION
                             mvarParticulars = "Pending TDS Receive From A/c " & mSBAcno & "\" & CType(mDepositNumber, String)
-                            mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                            mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                             mvarVoucherType = lVoucherType
                             mvarAcNo = mSBAcno
                         End If
@@ -1001,7 +1001,7 @@ Partial Public Class uDailyTransactions
                                 mvarAuto = 0
                                 mvarVoucherType = VoucherTypesEnum.NARRATION
                                 mvarParticulars = "Interest Amount for A/c " & mSBAcno & "\" & mDepositNumber
-                                mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                                mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                                 mvarVoucherType = lVoucherType
                                 GoTo ExcessInt
                             End If
@@ -1011,7 +1011,7 @@ Partial Public Class uDailyTransactions
 
                             mvarParticulars = "Interest Amount for A/c " & mSBAcno & "\" & mDepositNumber
                             mvarVoucherType = VoucherTypesEnum.NARRATION
-                            mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                            mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                             mvarVoucherType = lVoucherType
                         End If
 
@@ -1025,7 +1025,7 @@ Partial Public Class uDailyTransactions
                             If mvarAmount > 0 Then
                                 mvarAuto = 0
                                 mvarVoucherType = VoucherTypesEnum.NARRATION
-                                mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                                mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                                 mvarVoucherType = lVoucherType
                             End If
                             mvarParticulars = ""
@@ -1042,7 +1042,7 @@ ExcessInt:
                             mvarAuto = 0
                             mvarVoucherType = VoucherTypesEnum.NARRATION
                             mvarParticulars = "Interest Amount for A/c " & mSBAcno & "\" & mDepositNumber
-                            mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                            mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                             mvarVoucherType = lVoucherType
                         End If
                     End If
@@ -1153,7 +1153,7 @@ ExcessInt:
                                 mvarCrDr = 6
                             End If
                             mvarTrnType = 3
-                            mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                            mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                             If mBIN <> 0 And mBIN <> mPLNo1 Then
                                 If mReturn = True Then
                                     mvarAcNo = IIf(IsDBNull(.InterestPayableAccount), 0, .InterestPayableAccount)
@@ -1166,7 +1166,7 @@ ExcessInt:
                                         mvarCrDr = 3
                                     End If
                                     mvarTrnType = 3
-                                    mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                                    mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                                 End If
                                 mvarAcNo = IIf(IsDBNull(.InterestPayableAccount), 0, .InterestPayableAccount)
                                 mvarParticulars = " Excess Interest Payment  "
@@ -1203,7 +1203,7 @@ ExcessInt:
                                     mvarTrnType = 3
                                 End If
                                 If mvarAmount <> 0 Then
-                                    mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                                    mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                                 End If
                             Else
                                 ' Without a separate payable GL, this counts as success so the
@@ -1237,7 +1237,7 @@ ExcessInt:
                                         mvarAcNo = RemainAmtAcNo
                                         mvarParticulars = " Excess Interest Received for deposit " & mSBAcno
                                         If mvarAmount <> 0 Then
-                                            mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                                            mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                                         End If
                                     ElseIf RemainAmtPayMode = 3 Then
                                         lAcno = AcNo
@@ -1259,7 +1259,7 @@ ExcessInt:
                                                 .Favouring = "Auto vch for Payment of Excess Interest"
                                                 .RemmiterName = "Internal Voucher"
                                             End With
-                                            mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                                            mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                                         End If
                                         mvarVoucherType = VoucherTypesEnum.NARRATION
                                         AcNo = lAcno
@@ -1282,7 +1282,7 @@ ExcessInt:
                         Else
                             mvarTrnType = 3
                         End If
-                        mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                        mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                         ' In cash mode with no separate payable GL, the payout line uses CrDr 1 or
                         ' 4 with trn type 1. Every other case uses 3 or 6.
                         If RemainAmtPayMode <> 1 Then
@@ -1314,7 +1314,7 @@ ExcessInt:
                                     mvarTrnType = 3
                                 End If
                                 If mvarAmount <> 0 Then
-                                    mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                                    mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                                 End If
                             End If
                         Else
@@ -1351,7 +1351,7 @@ ExcessInt:
                                     mvarTrnType = 1
                                 End If
                                 If mvarAmount <> 0 Then
-                                    mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                                    mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                                 End If
                             End If
                         End If
@@ -1423,7 +1423,7 @@ ExcessInt:
                     mvarTokenID = mTokenID
                     If mvarAmount > 0 Then
                         mvarAuto = 0
-                        mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                        mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                     End If
                 End If
                 If mvarInterestDebitToOverdueAccount <> 0 AndAlso mOverdueIntAcno <> 0 AndAlso objAccount.IsAccountExists(mOverdueIntAcno) Then
@@ -1435,7 +1435,7 @@ ExcessInt:
                     mvarTokenID = mTokenID
                     mvarAmount = mvarInterestDebitToOverdueAccount
                     mvarAuto = 0
-                    mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                    mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                 End If
                 ' The original voucher is reloaded by branch, date and auto number and rewritten
                 ' with status 1. The member status is then reset to 0.
@@ -1459,12 +1459,12 @@ ExcessInt:
                     If mvarInterestCreditToPayable Then
                         mvarAmount = mvarInterestCreditToPayable
                         mvarAuto = 0
-                        mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                        mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                     End If
                     If mvarExcessInterestCreditToPayable <> 0 Then
                         mvarAmount = mvarExcessInterestCreditToPayable
                         mvarAuto = 0
-                        mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                        mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                     End If
                 End If
 
@@ -1488,7 +1488,7 @@ ExcessInt:
                             End If
                             If mvarAmount > 0 Then
                                 mvarAuto = 0
-                                mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                                mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                                 GoTo PLTrn12
                             End If
                         End If
@@ -1499,7 +1499,7 @@ ExcessInt:
                             mvarAmount = mRevIntToPayable
                             If mvarAmount > 0 Then
                                 mvarAuto = 0
-                                mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                                mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                             End If
                             mvarAmount = mvarInterestDebitToPayable - mRevIntToPayable
                             mvarTokenID = ""
@@ -1507,7 +1507,7 @@ ExcessInt:
                             mvarAmount = mvarInterestDebitToPayable
                             If mvarAmount > 0 Then
                                 mvarAuto = 0
-                                mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                                mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                             End If
                         End If
                     Else
@@ -1520,7 +1520,7 @@ ExcessInt:
 
                     If mvarAmount > 0 Then
                         mvarAuto = 0
-                        mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                        mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                     End If
 
                     If mvarInterestCreditToPL <> 0 Then
@@ -1529,7 +1529,7 @@ ExcessInt:
                         mvarAmount = mvarInterestCreditToPL
                         If mvarAmount > 0 Then
                             mvarAuto = 0
-                            mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                            mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                         End If
                     End If
 PLTrn12:
@@ -1544,7 +1544,7 @@ PLTrn12:
                         mvarAmount = mvarExcessInterestDebitToPayable
                         If mvarAmount > 0 Then
                             mvarAuto = 0
-                            mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                            mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                         End If
                     End If
                 End If
@@ -1561,21 +1561,21 @@ PLTrn12:
                     mvarAmount = mvarInterestProvisionCreditToPayable
                     mvarAuto = 0
                     mvarVoucherType = VoucherTypesEnum.NARRATION
-                    mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                    mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
 
                     'TRANSACTION ENTRY IN SB A/c 
 
                     mvarCrDr = 6
                     mvarAcNo = mSBAcno
                     mvarDepositNumber = mDepositNumber
-                    mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                    mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                 End If
                 If mvarInterestProvisionDebitToPayable <> 0 Then
                     mvarCrDr = 6
                     mvarAmount = mvarInterestProvisionDebitToPayable
                     mvarAuto = 0
                     mvarVoucherType = VoucherTypesEnum.NARRATION
-                    mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                    mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                 End If
             End If
 
@@ -1592,7 +1592,7 @@ PLTrn12:
                 mvarAmount = mvarTaxAmount
                 mvarAuto = 0
                 mvarVoucherType = VoucherTypesEnum.NARRATION
-                mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
             End If
 
             ' All PL legs are contra lines (trn 21). Each of the four amounts posts only when it
@@ -1618,25 +1618,25 @@ PLTrn12:
                     mvarCrDr = 3
                     mvarAmount = mvarInterestCreditToPL
                     mvarAuto = 0
-                    mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                    mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                 End If
                 If mvarInterestDebitToPL <> 0 Then
                     mvarCrDr = 6
                     mvarAmount = mvarInterestDebitToPL
                     mvarAuto = 0
-                    mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                    mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                 End If
                 If mvarInterestProvisionCreditToPL <> 0 Then
                     mvarCrDr = 3
                     mvarAmount = mvarInterestProvisionCreditToPL
                     mvarAuto = 0
-                    mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                    mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                 End If
                 If mvarInterestProvisionDebitToPL <> 0 Then
                     mvarCrDr = 6
                     mvarAmount = mvarInterestProvisionDebitToPL
                     mvarAuto = 0
-                    mReturn = InsertUpdateRecord(DataUpdateEnum.UpdateData)
+                    mReturn = InsertUpdateRecord(DataUpdateEnum.Update)
                 End If
             End If
 

@@ -107,7 +107,7 @@ Partial Public Class uDailyTransactions
 
                 ' Err.Raise throws, so a failed insert reaches the caller as the exception wrapped
                 ' by VSTLError, not as a False result.
-                If .InsertUpdateRecord(DataUpdateEnum.NewInsert) = False Then
+                If .InsertUpdateRecord(DataUpdateEnum.Insert) = False Then
                     Err.Raise(-2147220503, "Solroza.Banking.CBS.CBSProc.uDailyTransactions(MarkDDPaid)", "Insert Error")
                     MarkDDPaid = False
                     GoTo ExitFXN

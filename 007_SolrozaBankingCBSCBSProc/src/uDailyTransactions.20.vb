@@ -68,7 +68,7 @@ Partial Public Class uDailyTransactions
                     oLocker.RentPaidDate = TrnDate
                     oLocker.RentDueDate = LockerDetails.PeriodTo
 
-                    oLocker.InsertUpdateRecord(DataUpdateEnum.enuUpdate)
+                    oLocker.InsertUpdateRecord(DataUpdateEnum.Update)
                 Else
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0335") & "|"
                     Exit Function
@@ -77,7 +77,7 @@ Partial Public Class uDailyTransactions
                 If oLockerAccount.GetRecord(mvarAcNo) = True Then
                     oLockerAccount.RentPaidDate = TrnDate
 
-                    oLockerAccount.InsertUpdateRecord(DataUpdateEnum.enuUpdate)
+                    oLockerAccount.InsertUpdateRecord(DataUpdateEnum.Update)
                 Else
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0336") & "|"
                     Exit Function
@@ -207,7 +207,7 @@ Partial Public Class uDailyTransactions
                         Particulars = "Split Against " & VB6.Format(pIBITDate, "DD/MMM/YYYY") & "/" & pNumber
                         IBIT.Status = StatusEnum.Closed
                         TrnDate = FetchWorkingDate(pBranchCode)
-                        InsertUpdateRecord(DataUpdateEnum.enuInsert)
+                        InsertUpdateRecord(DataUpdateEnum.Insert)
                     End If
                 End With
             Next i
@@ -216,7 +216,7 @@ Partial Public Class uDailyTransactions
             ' that update succeeds.
             If IBIT.GetRecord(pBranchCode, pCode, pyear, pNumber, intIBITOrgResp, Nothing) Then
                 IBIT.IsEntrySplit = bEnum.YesNoNumbers.enuYes
-                If IBIT.InsertUpdateRecord(DataUpdateEnum.enuUpdate) Then
+                If IBIT.InsertUpdateRecord(DataUpdateEnum.Update) Then
                     SaveAll()
                 End If
             End If
@@ -240,7 +240,7 @@ Exit_fun:
                 .DepositNumber = DepositNumber
                 ' The passbook row is keyed by this entry's auto number, date, branch, account and
                 ' deposit number, so it must run after the entry has its auto number.
-                MakeEntryInTrnPassBook = .InsertUpdateRecord(DataUpdateEnum.enuInsert)
+                MakeEntryInTrnPassBook = .InsertUpdateRecord(DataUpdateEnum.Insert)
 
             End With
             objPassBook = Nothing
@@ -513,7 +513,7 @@ Exit_fun:
                 Exit Function
             End If
 
-            If (InsertUpdateRecord(DataUpdateEnum.enuInsert) = False) Then
+            If (InsertUpdateRecord(DataUpdateEnum.Insert) = False) Then
                 ErrorStr = GetBusinessMessage(BusinessCommon.BusinessResource.TransResource,
                                                   "Trn0355") 'Error fired during updation'
                 Exit Function
@@ -542,7 +542,7 @@ Exit_fun:
             Auto_Renamed = 0
             TrnProcessType = TransProcessEnum.TrnEntry
 
-            If InsertUpdateRecord(DataUpdateEnum.enuInsert) = False Then
+            If InsertUpdateRecord(DataUpdateEnum.Insert) = False Then
                 ErrorStr = GetBusinessMessage(BusinessCommon.BusinessResource.TransResource,
                                                   "Trn0355") 'Error fired during updation'
                 Exit Function

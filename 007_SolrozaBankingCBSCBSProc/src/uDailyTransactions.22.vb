@@ -67,7 +67,7 @@ Partial Public Class uDailyTransactions
                     dblTotTransfer = dblTotTransfer + decChargeAmount
                     strDebitAcs = strDebitAcs & dblAcNo & ","
 
-                    bRetValue = Me.InsertUpdateRecord(DataUpdateEnum.Add)
+                    bRetValue = Me.InsertUpdateRecord(DataUpdateEnum.Insert)
                     If Not bRetValue Then
                         GenerateFundsSweepingVouchers = False
                         RaiseEvent NotifyEventMsg(GetBusinessMessage(BusinessResource.TransResource, "Trn0369")) 'Error in inserting transaction in funds sweeping.
@@ -96,7 +96,7 @@ Partial Public Class uDailyTransactions
 
                 ' A long list of source accounts is cut at 100 characters.
                 Me.Particulars = Microsoft.VisualBasic.Left("Funds transfered from a/cs:" & strDebitAcs, 100)
-                bRetValue = Me.InsertUpdateRecord(DataUpdateEnum.Add)
+                bRetValue = Me.InsertUpdateRecord(DataUpdateEnum.Insert)
                 If Not bRetValue Then
                     GenerateFundsSweepingVouchers = False
                     RaiseEvent NotifyEventMsg(GetBusinessMessage(BusinessResource.TransResource, "Trn0372")) 'Error in inserting transaction for funds sweeping.
@@ -120,7 +120,7 @@ Partial Public Class uDailyTransactions
                     Me.TrnType = TransactionTypesEnum.Charges
                     Me.Particulars = "Funds Sweeping Charges"
                     Me.TrnProcessType = TransProcessEnum.Clearing
-                    bRetValue = Me.InsertUpdateRecord(DataUpdateEnum.Add)
+                    bRetValue = Me.InsertUpdateRecord(DataUpdateEnum.Insert)
                     If bRetValue Then
                         RaiseEvent NotifyEventMsg(String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0375"), decChgAmt, Me.Auto_Renamed))
                     Else
@@ -137,7 +137,7 @@ Partial Public Class uDailyTransactions
                     Me.Particulars = "Funds Sweeping Charges For A/c:" & dblCrAcno & " Against Trans#:" & Me.Auto_Renamed
                     Me.Auto_Renamed = 0
                     Me.TrnProcessType = TransProcessEnum.Clearing
-                    bRetValue = Me.InsertUpdateRecord(DataUpdateEnum.Add)
+                    bRetValue = Me.InsertUpdateRecord(DataUpdateEnum.Insert)
                     If bRetValue Then
                         RaiseEvent NotifyEventMsg(String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0377"), decChgAmt, Me.Auto_Renamed))
                     Else
@@ -218,7 +218,7 @@ Partial Public Class uDailyTransactions
                         'Obtain LoanTranDetails
                         If LoanTrnDetObj.GetRecord(SplitAcInfo(0), Val(SplitAcInfo(1)), BranchCode) Then
                             LoanTrnDetObj.Status = TransactionStatusEnum.Reversed
-                            LoanTrnDetObj.InsertUpdateRecord(DataUpdateEnum.Modify)
+                            LoanTrnDetObj.InsertUpdateRecord(DataUpdateEnum.Update)
                         End If
                         ' A new detail row is added after the earlier one is marked Reversed. The
                         ' amount goes to the Rec field on a credit and the Due field on a debit.
@@ -247,10 +247,10 @@ Partial Public Class uDailyTransactions
                                     .DueInterest = Val(SplitAcInfo(2))
                                 End If
                             End If
-                            .InsertUpdateRecord(DataUpdateEnum.Add)
+                            .InsertUpdateRecord(DataUpdateEnum.Insert)
                         End With
 
-                        Me.Accounts.LoanDetails.InsertUpdateRecord(DataUpdateEnum.Modify)
+                        Me.Accounts.LoanDetails.InsertUpdateRecord(DataUpdateEnum.Update)
 
                     Else
                         ' This branch reads fields 3 to 6 at the Update TrnLoanInstalDetails step
@@ -349,7 +349,7 @@ Partial Public Class uDailyTransactions
                         With LoanTrnDetObj
                             If .GetRecord(SplitAcInfo(0), Val(SplitAcInfo(1)), BranchCode) Then
                                 LoanTrnDetObj.Status = TransactionStatusEnum.Reversed
-                                LoanTrnDetObj.InsertUpdateRecord(DataUpdateEnum.Modify)
+                                LoanTrnDetObj.InsertUpdateRecord(DataUpdateEnum.Update)
                             End If
                         End With
                         With LoanTrnDetObj
@@ -367,10 +367,10 @@ Partial Public Class uDailyTransactions
                             .RecCharges = Val(SplitAcInfo(4))
                             .RecPenal = Val(SplitAcInfo(5))
                             .RecInterest = Val(SplitAcInfo(6))
-                            .InsertUpdateRecord(DataUpdateEnum.Add)
+                            .InsertUpdateRecord(DataUpdateEnum.Insert)
                         End With
                     End If
-                    Me.Accounts.LoanDetails.InsertUpdateRecord(DataUpdateEnum.Modify)
+                    Me.Accounts.LoanDetails.InsertUpdateRecord(DataUpdateEnum.Update)
                 End If
             End If
 

@@ -49,7 +49,7 @@ Partial Public Class uDailyTransactions
                         End If
 
                         If (TrnProcessType = TransProcessEnum.ConfirmationAfterFinalPosting) And PostOffLine = False Then
-                            Success = .InsertUpdateRecord(DataUpdateEnum.Create)
+                            Success = .InsertUpdateRecord(DataUpdateEnum.Insert)
                         Else
                             Success = True
                         End If
@@ -266,7 +266,7 @@ Partial Public Class uDailyTransactions
                 ChequeDate = OrgTrnDate
                 TrnProcessType = TransProcessEnum.ConfirmationWithFinalPosting
 
-                Success = InsertUpdateRecord(DataUpdateEnum.Create)
+                Success = InsertUpdateRecord(DataUpdateEnum.Insert)
 
 
                 If Success = True Then
@@ -282,7 +282,7 @@ Partial Public Class uDailyTransactions
                     .Particulars = vrOrgTrnDate & Chr(28) & lgOrgRecNo & Chr(28) & crTrnAmt & Chr(28) & MyTrnLoanObj.RecPrinciple & Chr(28) & MyTrnLoanObj.RecCharges & Chr(28) & MyTrnLoanObj.RecPenal & Chr(28) & MyTrnLoanObj.RecInterest
                     .ScrollID = ScrollID
                     .Status = TransactionStatusEnum.Varified
-                    UpdateSpecialTransaction(DataUpdateEnum.Create)
+                    UpdateSpecialTransaction(DataUpdateEnum.Insert)
                 End With
 
 
@@ -298,7 +298,7 @@ Partial Public Class uDailyTransactions
                 TrnProcessType = TransProcessEnum.ConfirmationWithFinalPosting
                 Particulars = "Loan Install Recv Voucher Thru Rev,Agst Rec:" & lgOrgRecNo & " And Agst Dr A/c:" & dblOrgAcno
 
-                Success = InsertUpdateRecord(DataUpdateEnum.Create)
+                Success = InsertUpdateRecord(DataUpdateEnum.Insert)
 
                 If Success = True Then
                     RaiseEvent NotifyEventMsg(String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0387"), Auto_Renamed))
@@ -308,7 +308,7 @@ Partial Public Class uDailyTransactions
                         .Particulars = vrOrgTrnDate & Chr(28) & lgOrgRecNo & Chr(28) & crTrnAmt & Chr(28) & MyTrnLoanObj.RecPrinciple & Chr(28) & MyTrnLoanObj.RecCharges & Chr(28) & MyTrnLoanObj.RecPenal & Chr(28) & MyTrnLoanObj.RecInterest
                         .ScrollID = ScrollID
                         .Status = TransactionStatusEnum.Varified
-                        UpdateSpecialTransaction(DataUpdateEnum.Create)
+                        UpdateSpecialTransaction(DataUpdateEnum.Insert)
                     End With
 
                 Else
@@ -398,7 +398,7 @@ Partial Public Class uDailyTransactions
                 VoucherTakenFrom = ModuleTypesEnum.FinAccounting
 
                 ChequeDate = OrgTrnDate
-                Success = InsertUpdateRecord(DataUpdateEnum.Create)
+                Success = InsertUpdateRecord(DataUpdateEnum.Insert)
 
                 If Success = True Then
 
@@ -419,7 +419,7 @@ Partial Public Class uDailyTransactions
                     .Particulars = vrOrgTrnDate & Chr(28) & lgOrgRecNo & Chr(28) & Math.Abs(crTrnAmt) & Chr(28) & MyClnTrnLoanObj.DuePrinciple & Chr(28) & MyClnTrnLoanObj.DueCharges & Chr(28) & MyClnTrnLoanObj.DuePenal & Chr(28) & MyClnTrnLoanObj.DueInterest
                     .ScrollID = ScrollID
                     .Status = TransactionStatusEnum.Varified
-                    UpdateSpecialTransaction(DataUpdateEnum.Create)
+                    UpdateSpecialTransaction(DataUpdateEnum.Insert)
                 End With
 
                 If IntPayableGLAccount > 0 Then
@@ -448,7 +448,7 @@ Partial Public Class uDailyTransactions
                         Particulars = "Loan Dr Charges Reversal Voucher Agst Rec:" & trnAuto
                     End If
 
-                    Success = InsertUpdateRecord(DataUpdateEnum.Create)
+                    Success = InsertUpdateRecord(DataUpdateEnum.Insert)
                     If Success = True Then
                         RaiseEvent NotifyEventMsg(String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0395"), Auto_Renamed)) 'Loan Interest Installment Reversal Voucher
                         RaiseEvent NotifyEventMsg(String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0514"), trnScrollID)) 'Loan Interest Installment Reversal Voucher

@@ -57,7 +57,7 @@ Partial Public Class uDailyTransactions
                 ChequeDate = vrSysDate
                 TrnProcessType = TransProcessEnum.Automatic
 
-                blnfound = InsertUpdateRecord(DataUpdateEnum.Initial_Data_Entry)
+                blnfound = InsertUpdateRecord(DataUpdateEnum.Insert)
                 If blnfound Then
                     RaiseEvent NotifyEventMsg(String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0384"), Auto_Renamed))
                 Else
@@ -76,7 +76,7 @@ Partial Public Class uDailyTransactions
                     ' UpdateSpecialTransaction takes TrnNo from Auto_Renamed, so this must run
                     ' after the credit insert and before Auto_Renamed is cleared for the debit
                     ' entry.
-                    UpdateSpecialTransaction(DataUpdateEnum.Initial_Data_Entry)
+                    UpdateSpecialTransaction(DataUpdateEnum.Insert)
                 End With
 
                 'Generate Loan Principle Voucher Thrue Reversal
@@ -92,7 +92,7 @@ Partial Public Class uDailyTransactions
                 TrnProcessType = TransProcessEnum.Automatic
 
 
-                blnfound = InsertUpdateRecord(DataUpdateEnum.Initial_Data_Entry)
+                blnfound = InsertUpdateRecord(DataUpdateEnum.Insert)
                 If blnfound Then
                     RaiseEvent NotifyEventMsg(String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0387"), Auto_Renamed))
                     RaiseEvent NotifyEventMsg(String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0514"), ScrollID))
@@ -104,7 +104,7 @@ Partial Public Class uDailyTransactions
                                     Chr(28) & objLoan.RecPenal & Chr(28) & objLoan.RecInterest
                         .Status = 1
                         .ScrollID = ScrollID
-                        UpdateSpecialTransaction(DataUpdateEnum.Initial_Data_Entry)
+                        UpdateSpecialTransaction(DataUpdateEnum.Insert)
                     End With
                 Else
                     MarkLoanPrincipleReversal = False
@@ -237,7 +237,7 @@ LastLine:
                 TrnProcessType = TransProcessEnum.Inward_OverDifferences
                 Particulars = "Differnce Entry Generated For I/w Clg Over"
 
-                GenerateInwardClgOverDiffEntry = InsertUpdateRecord(DataUpdateEnum.Initial_Data_Entry)
+                GenerateInwardClgOverDiffEntry = InsertUpdateRecord(DataUpdateEnum.Insert)
             Else
                 '~ GL A/c Not Found
                 ErrorStr = GetBusinessMessage(BusinessResource.TransResource, "Trn0403") & "|"
@@ -390,7 +390,7 @@ LastLine:
                         MarkLoanCharges = False
                         Exit Function
                     End If
-                    blnFound = InsertUpdateRecord(DataUpdateEnum.Initial_Data_Entry)
+                    blnFound = InsertUpdateRecord(DataUpdateEnum.Insert)
                     If blnFound Then
                         RaiseEvent NotifyEventMsg(String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0406"), Auto_Renamed))
                         'Generate Sundry Credit Entry
@@ -412,7 +412,7 @@ LastLine:
                             MarkLoanCharges = False
                             Exit Function
                         End If
-                        blnFound = InsertUpdateRecord(DataUpdateEnum.Initial_Data_Entry)
+                        blnFound = InsertUpdateRecord(DataUpdateEnum.Insert)
                         If blnFound Then
                             RaiseEvent NotifyEventMsg(String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0408"), Auto_Renamed))
                             RaiseEvent NotifyEventMsg(String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0516"), ScrollID))
@@ -517,7 +517,7 @@ LastLine:
                 End With
             End If
             With MySplTrnObj
-                .InsertUpdateRecord(DataUpdateEnum.Initial_Data_Entry)
+                .InsertUpdateRecord(DataUpdateEnum.Insert)
             End With
             objConst = Nothing
         Catch ex As Exception

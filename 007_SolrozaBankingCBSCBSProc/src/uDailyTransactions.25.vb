@@ -62,7 +62,7 @@ Partial Public Class uDailyTransactions
                 ' written.
                 If GetRecord(BranchCode, CDate(TrnDate), pTaxVchAuto, Nothing) Then
                     Amount = pTDSAmount
-                    If InsertUpdateRecord(DataUpdateEnum.Modify) Then
+                    If InsertUpdateRecord(DataUpdateEnum.Update) Then
 
                     End If
                 End If
@@ -105,7 +105,7 @@ Partial Public Class uDailyTransactions
                 TrnProcessType = TransProcessEnum.PrimaryTransactions
 
 
-                If Not InsertUpdateRecord(DataUpdateEnum.Add) Then
+                If Not InsertUpdateRecord(DataUpdateEnum.Insert) Then
                     PostOthPayTDSVoucher = False
                 Else
                     PostOthPayTDSVoucher = True
@@ -173,7 +173,7 @@ Partial Public Class uDailyTransactions
                     ' write.
                     mvarOffLineInd = OffLineIndEnum.OnLine
                     PostOffLine = True
-                    RstFetch = InsertUpdateRecord(DataUpdateEnum.Modify)
+                    RstFetch = InsertUpdateRecord(DataUpdateEnum.Update)
 
                     ''WHEN PROBLEM IN INSERTING RECORD
                     If RstFetch = False Then

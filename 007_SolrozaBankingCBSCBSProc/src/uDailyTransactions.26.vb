@@ -39,7 +39,7 @@ Partial Public Class uDailyTransactions
             '           each of the linked journal entry record is same as the Else part of the Block as the
             '           case for Journal entry with Cash part also is same
 
-            If BranchCode <> TransactionCode And VoucherType = VoucherTypesEnum.CashOBLoanEntry And VoucherTakenFrom = ModuleTypesEnum.Loans And GetBankNature() <> ENUM_BANKNATURE.Investment And GetBankNature() <> ENUM_BANKNATURE.Bank_Union_Cooporative Then
+            If BranchCode <> TransactionCode And VoucherType = VoucherTypesEnum.CashOBLoanEntry And VoucherTakenFrom = ModuleTypesEnum.Loans And GetBankNature() <> BankNatureEnum.Investment And GetBankNature() <> BankNatureEnum.Bank_Union_Cooporative Then
 
                 ' This path runs only when BranchCode differs from TransactionCode and the bank
                 ' nature is neither Investment nor Bank_Union_Cooporative. Each linked journal row
@@ -73,7 +73,7 @@ Partial Public Class uDailyTransactions
                                             'Delete Transaction for Interest Applied transaction
                                             'Change the Amount to be recovered in the Account Master
 
-                                            If GetBankNature() = ENUM_BANKNATURE.Bank_Commercial AndAlso .RecInterest > 0 Then
+                                            If GetBankNature() = BankNatureEnum.Bank_Commercial AndAlso .RecInterest > 0 Then
                                                 ' This runs only for commercial banks, and only
                                                 ' while some recovered interest remains. It passes
                                                 ' the balance left after subtracting this
@@ -88,7 +88,7 @@ Partial Public Class uDailyTransactions
                                                 ' the whole recovered interest, penal and charges
                                                 ' back into silent dues. Other banks restore only
                                                 ' the silent amounts the transaction itself carried.
-                                                If GetBankNature() = ENUM_BANKNATURE.Investment OrElse GetBankNature() = ENUM_BANKNATURE.Bank_Union_Cooporative OrElse (ConfigurationManager.AppSettings("BankShortName") & "").ToUpper = "RCBL" Then
+                                                If GetBankNature() = BankNatureEnum.Investment OrElse GetBankNature() = BankNatureEnum.Bank_Union_Cooporative OrElse (ConfigurationManager.AppSettings("BankShortName") & "").ToUpper = "RCBL" Then
                                                     .DueSilentInterest = .DueSilentInterest + objTrnLoanDetails.RecInterest
                                                     .DueSilentPenal = .DueSilentPenal + objTrnLoanDetails.RecPenal
                                                     ' Charges go back net of the insurance charge,
@@ -103,7 +103,7 @@ Partial Public Class uDailyTransactions
                                                 ' when the deleted transaction was a debit or a cash
                                                 ' deposit.
                                                 If CrDr = TransactionNatureEnum.Debit OrElse CrDr = TransactionNatureEnum.CashDeposit Then
-                                                    If GetBankNature() = ENUM_BANKNATURE.Investment OrElse GetBankNature() = ENUM_BANKNATURE.Bank_Union_Cooporative OrElse (ConfigurationManager.AppSettings("BankShortName") & "").ToUpper = "RCBL" Then
+                                                    If GetBankNature() = BankNatureEnum.Investment OrElse GetBankNature() = BankNatureEnum.Bank_Union_Cooporative OrElse (ConfigurationManager.AppSettings("BankShortName") & "").ToUpper = "RCBL" Then
                                                         .DuePenal = .DuePenal - objTrnLoanDetails.RecPenal
                                                         .DueInterest = .DueInterest - objTrnLoanDetails.RecInterest
                                                         .DueCharges = .DueCharges - (objTrnLoanDetails.RecCharges - objTrnLoanDetails.InsuranceChg)
@@ -119,7 +119,7 @@ Partial Public Class uDailyTransactions
                                                     ' one above. A BankGroup bank therefore takes the
                                                     ' Else branch for dues and this branch for the
                                                     ' master totals.
-                                                    If GetBankNature() = ENUM_BANKNATURE.Investment OrElse GetBankNature() = ENUM_BANKNATURE.Bank_Union_Cooporative OrElse GetBankNature() = ENUM_BANKNATURE.BankGroup OrElse (ConfigurationManager.AppSettings("BankShortName") & "").ToUpper = "RCBL" Then
+                                                    If GetBankNature() = BankNatureEnum.Investment OrElse GetBankNature() = BankNatureEnum.Bank_Union_Cooporative OrElse GetBankNature() = BankNatureEnum.BankGroup OrElse (ConfigurationManager.AppSettings("BankShortName") & "").ToUpper = "RCBL" Then
                                                         Accounts.AccountMaster.InterestInd7 = Accounts.AccountMaster.InterestInd7 + objTrnLoanDetails.RecInterest
                                                         Accounts.AccountMaster.PenalInterestInd7 = Accounts.AccountMaster.PenalInterestInd7 + objTrnLoanDetails.RecPenal
                                                         Accounts.AccountMaster.UnrecoverCharg = Accounts.AccountMaster.UnrecoverCharg + objTrnLoanDetails.RecCharges - objTrnLoanDetails.InsuranceChg
@@ -218,13 +218,13 @@ Partial Public Class uDailyTransactions
                                 'Delete Transaction for Interest Applied transaction
                                 'Change the Amount to be recovered in the Account Master
 
-                                If GetBankNature() = ENUM_BANKNATURE.Bank_Commercial AndAlso .RecInterest > 0 Then
+                                If GetBankNature() = BankNatureEnum.Bank_Commercial AndAlso .RecInterest > 0 Then
                                     objTrnLoanDetails.RevertIntAppAmt(mvarAcNo, .RecInterest)
                                 End If
 
                                 If Accounts.AccountMaster.InterestIndDr = InterestIndEnum.Recovery Then
 
-                                    If GetBankNature() = ENUM_BANKNATURE.Investment OrElse GetBankNature() = ENUM_BANKNATURE.Bank_Union_Cooporative OrElse (ConfigurationManager.AppSettings("BankShortName") & "").ToUpper = "RCBL" Then
+                                    If GetBankNature() = BankNatureEnum.Investment OrElse GetBankNature() = BankNatureEnum.Bank_Union_Cooporative OrElse (ConfigurationManager.AppSettings("BankShortName") & "").ToUpper = "RCBL" Then
                                         .DueSilentInterest = .DueSilentInterest + objTrnLoanDetails.RecInterest
                                         .DueSilentPenal = .DueSilentPenal + objTrnLoanDetails.RecPenal
                                         .DueSilentCharges = .DueSilentCharges + objTrnLoanDetails.RecCharges - objTrnLoanDetails.InsuranceChg
@@ -233,7 +233,7 @@ Partial Public Class uDailyTransactions
                                         .DueSilentPenal = .DueSilentPenal + objTrnLoanDetails.DueSilentPenal
                                     End If
                                     If CrDr = TransactionNatureEnum.Debit OrElse CrDr = TransactionNatureEnum.CashDeposit Then
-                                        If GetBankNature() = ENUM_BANKNATURE.Investment OrElse GetBankNature() = ENUM_BANKNATURE.Bank_Union_Cooporative OrElse (ConfigurationManager.AppSettings("BankShortName") & "").ToUpper = "RCBL" Then
+                                        If GetBankNature() = BankNatureEnum.Investment OrElse GetBankNature() = BankNatureEnum.Bank_Union_Cooporative OrElse (ConfigurationManager.AppSettings("BankShortName") & "").ToUpper = "RCBL" Then
                                             .DuePenal = .DuePenal - objTrnLoanDetails.RecPenal
                                             .DueInterest = .DueInterest - objTrnLoanDetails.RecInterest
                                             .DueCharges = .DueCharges - (objTrnLoanDetails.RecCharges - objTrnLoanDetails.InsuranceChg)
@@ -242,7 +242,7 @@ Partial Public Class uDailyTransactions
                                             .DueInterest = .DueInterest - (objTrnLoanDetails.RecInterest + objTrnLoanDetails.DueSilentInterest)
                                             Accounts.LoanDetails.RecInterest = Accounts.LoanDetails.RecInterest - objTrnLoanDetails.DueSilentInterest
                                         End If
-                                        If GetBankNature() = ENUM_BANKNATURE.Investment OrElse GetBankNature() = ENUM_BANKNATURE.Bank_Union_Cooporative OrElse GetBankNature() = ENUM_BANKNATURE.BankGroup OrElse (ConfigurationManager.AppSettings("BankShortName") & "").ToUpper = "RCBL" Then
+                                        If GetBankNature() = BankNatureEnum.Investment OrElse GetBankNature() = BankNatureEnum.Bank_Union_Cooporative OrElse GetBankNature() = BankNatureEnum.BankGroup OrElse (ConfigurationManager.AppSettings("BankShortName") & "").ToUpper = "RCBL" Then
                                             Accounts.AccountMaster.InterestInd7 = Accounts.AccountMaster.InterestInd7 + objTrnLoanDetails.RecInterest
                                             Accounts.AccountMaster.PenalInterestInd7 = Accounts.AccountMaster.PenalInterestInd7 + objTrnLoanDetails.RecPenal
                                             Accounts.AccountMaster.UnrecoverCharg = Accounts.AccountMaster.UnrecoverCharg + objTrnLoanDetails.RecCharges - objTrnLoanDetails.InsuranceChg
@@ -318,7 +318,7 @@ Partial Public Class uDailyTransactions
                             ' At this bank nature the service charge was part of the disbursed
                             ' principal, so both are reversed. Amount 50000 with mSerChgAmt 500
                             ' lowers Principle by 50500.
-                            If GetBankNature() = ENUM_BANKNATURE.Bank_Union_Cooperative_Multiplic Then
+                            If GetBankNature() = BankNatureEnum.Bank_Union_Cooperative_Multiplic Then
                                 With Accounts.LoanDetails
                                     .Principle = .Principle - (Amount + mSerChgAmt)
                                     ' Once no principal is left, the last disbursement date is

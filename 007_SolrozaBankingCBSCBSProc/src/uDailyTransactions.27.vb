@@ -212,7 +212,7 @@ Partial Public Class uDailyTransactions
                         ' so it must be authorised again.
                         Amount = OtherPayment.TDSAmount
                         Authorised = 0
-                        InsertUpdateRecord(DataUpdateEnum.UpdateRec)
+                        InsertUpdateRecord(DataUpdateEnum.Update)
                         GetRecord(BranchCode, TrnDate, intProcessAuto, Nothing)
                     End If
                 End If
@@ -250,7 +250,7 @@ Partial Public Class uDailyTransactions
             If GetRecord(BranchCode, TrnDate, intProcessAuto, Nothing) Then
                 OthPayCrAuto = Auto_Renamed
                 Status = 1
-                InsertUpdateRecord(DataUpdateEnum.UpdateRec)
+                InsertUpdateRecord(DataUpdateEnum.Update)
             Else
                 DelTaxVchNoAgainstOthPay = False
                 Exit Function

@@ -149,7 +149,7 @@ Partial Public Class uDailyTransactions
 
                 ' Any exception is swallowed and leaves the result False, so callers must check
                 ' the return value.
-                InsertDepositTransWithOldDepValues = .InsertUpdateRecord(EnumClass.DataUpdateEnum.NewRecord)
+                InsertDepositTransWithOldDepValues = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
             End With
             ObjDepTrans = Nothing
 
@@ -284,7 +284,7 @@ Partial Public Class uDailyTransactions
                         .TDSReceived = objTrn.TDSReceived
                         .TenderDepositName = objTrn.TenderDepositName
                         ' The master is updated in place and the snapshot row is left as it is.
-                        ReverseTDRDFull_PartPaymentWhenDelete = .InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateRecord)
+                        ReverseTDRDFull_PartPaymentWhenDelete = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                     End With
                 End If
             End If
@@ -384,7 +384,7 @@ Partial Public Class uDailyTransactions
                 End If
                 With Accounts
                     .DepositMaster.Status = EnumClass.DepositStatusEnum.Closed
-                    DeleteTDTransactions = .DepositMaster.InsertUpdateRecord(EnumClass.DataUpdateEnum.UpdateRecord)
+                    DeleteTDTransactions = .DepositMaster.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                 End With
             End If
         Catch Err As Exception
@@ -467,7 +467,7 @@ Partial Public Class uDailyTransactions
                     .DueInterest = Me.Amount
                     .TrnDate = Me.TrnDate
                     ' Always inserts a new row and never updates an existing one.
-                    UpdateLoanIntDetails = .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.NewRecord)
+                    UpdateLoanIntDetails = .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert)
                 End With
             Else
                 UpdateLoanIntDetails = True

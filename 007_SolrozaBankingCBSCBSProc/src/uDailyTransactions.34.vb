@@ -812,7 +812,7 @@ Partial Public Class uDailyTransactions
                                 objBankAccount.LockerAccount.AppropriationAmount = Math.Round(lLockerProposAmt - lLockerTrnCharge, 2)
                                 objBankAccount.LockerAccount.AppropriationDate = objBankParam.WorkingDate
                             End If
-                            objBankAccount.LockerAccount.InsertUpdateRecord(DataUpdateEnum.UpdateRecord)
+                            objBankAccount.LockerAccount.InsertUpdateRecord(DataUpdateEnum.Update)
                         Catch ex As Exception
                         End Try
                     End If

@@ -69,7 +69,7 @@ Partial Public Class uDailyTransactions
                     .TerminalID = mvarAuthorisationNode
                     .OprRunDate = mvarAuthorisationTime
                     .OprUserId = mvarSupervisor
-                    .InsertUpdateRecord(DataUpdateEnum.AddRecord)
+                    .InsertUpdateRecord(DataUpdateEnum.Insert)
                 End With
             Next
 
@@ -182,7 +182,7 @@ Partial Public Class uDailyTransactions
 
                 ' First leg: posted to the account-currency nostro with the opposite nature, the
                 ' transaction amount and the caller's rate.
-                blnOk = Me.InsertUpdateRecord(DataUpdateEnum.AddRecord)
+                blnOk = Me.InsertUpdateRecord(DataUpdateEnum.Insert)
                 If blnOk Then
                     ' Both values are read after the insert, so the caller gets back the scroll ID
                     ' and auto number as they stand once the record is added.
@@ -208,7 +208,7 @@ Partial Public Class uDailyTransactions
                     TrnProcessType = TransProcessEnum.CrossCurrency
                     mvarChequeNumber = 0
 
-                    blnOk = Me.InsertUpdateRecord(DataUpdateEnum.AddRecord)
+                    blnOk = Me.InsertUpdateRecord(DataUpdateEnum.Insert)
                     If blnOk Then
                         lngNewAuto = mvarAuto
                         RaiseEvent NotifyEventMsg(String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0535"), pstrTrnCurrencyCode, lngNewAuto, VB6.Format(mvarAmount, "0.0000")))
@@ -374,7 +374,7 @@ Partial Public Class uDailyTransactions
             TrnProcessType = TransProcessEnum.CrossCurrency
             mvarChequeNumber = 0
 
-            GenerateTellerAcEntry = Me.InsertUpdateRecord(DataUpdateEnum.AddRecord)
+            GenerateTellerAcEntry = Me.InsertUpdateRecord(DataUpdateEnum.Insert)
 
             objAccounts = Nothing
         Catch ex As Exception

@@ -183,7 +183,7 @@ Partial Public Class uDailyTransactions
                         Me.mvarTransactionCode = pTrnHostBr
 
                         Me.mvarChequeNumber = 0
-                        If InsertUpdateRecord(DataUpdateEnum.Add_Record) = True Then
+                        If InsertUpdateRecord(DataUpdateEnum.Insert) = True Then
                             '4.1 Retrieve Branch Ho Ac No. = RFI Account. 
                             '4.2 Enter LCY amount, + Credit or Debit Account Code.
                             Me.mvarBranchCode = pAcHostBr
@@ -244,7 +244,7 @@ Partial Public Class uDailyTransactions
                             'Hence for subsequent local office credit entries trf tbl AutNo was not updated.. 
                             'NEFT/RTGS-Debit way no issue as we normally maintain Trf tbl as First come first serve basis.
                             '18.02.2017 Updates Trf tables. This is checked for Non-Inc, REceipt, Sundry, Accept DD.
-                            If InsertUpdateRecord(DataUpdateEnum.Add_Record) = True Then
+                            If InsertUpdateRecord(DataUpdateEnum.Insert) = True Then
                                 ' Runs only after the customer-account insert succeeds, so
                                 ' Auto_Renamed is read after that entry has been added, and the
                                 ' remittance link is updated against the original auto number and
@@ -367,7 +367,7 @@ Partial Public Class uDailyTransactions
                         ' On this path, the head-office leg is inserted before the customer
                         ' account, and the commission details are parsed only after both the
                         ' head-office leg and the customer-account entry are prepared.
-                        If InsertUpdateRecord(DataUpdateEnum.Add_Record) = True Then
+                        If InsertUpdateRecord(DataUpdateEnum.Insert) = True Then
                             '3.2 Retrieve Branch Ho Ac No. = RFI Account. 
                             '3.3 Enter SCY amount, + Credit or Debit Account Code.
                             Me.mvarBranchCode = pAcHostBr
@@ -471,7 +471,7 @@ Partial Public Class uDailyTransactions
                                 Me.mvarParticulars = pParticulars & Me.mvarTransactionCode & " Cash Transaction"
                             End If
                             '
-                            If InsertUpdateRecord(DataUpdateEnum.Add_Record) = True Then
+                            If InsertUpdateRecord(DataUpdateEnum.Insert) = True Then
                                 '18.02.2017 Updates Trf tables. This is checked for Non-Inc, RCPT, Sundry, Accp DD.
                                 If pOrgVchType = VoucherTypesEnum.Accept_Demand_Draft Then
                                     olnkTrfHo = New CBSData.dTrnRemitDetails
@@ -532,7 +532,7 @@ Partial Public Class uDailyTransactions
                                     ' TrnProcessType is set again after it was restored.
                                     Me.TrnProcessType = TransProcessEnum.Transaction_Authorisation
                                     Me.mvarSystemGenerated = 1
-                                    If InsertUpdateRecord(DataUpdateEnum.Add_Record) = True Then
+                                    If InsertUpdateRecord(DataUpdateEnum.Insert) = True Then
                                         '4.2.2.ii Retrieve Branch Ac No for Branch Ho Ac No and Ac Branch. = RFI Account.
                                         '4.2.2.i Enter SCY amount, + Credit or Debit Account Code.
                                         Me.mvarAcNo = outAcACno1
@@ -556,7 +556,7 @@ Partial Public Class uDailyTransactions
                                         Me.mvarSystemGenerated = 1
                                         ' The result of this last insert is not checked and does
                                         ' not change the return value.
-                                        InsertUpdateRecord(DataUpdateEnum.Add_Record)
+                                        InsertUpdateRecord(DataUpdateEnum.Insert)
                                     End If '4.5.2.ii
                                 End If '4.5
                             End If '3.6

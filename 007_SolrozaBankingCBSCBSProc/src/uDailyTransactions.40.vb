@@ -44,7 +44,7 @@ Partial Public Class uDailyTransactions
                 .Particulars = "Advance Loan Recovery Charges"
                 .ServiceTaxVoucherInfo = objLoanAdv.STChargesVoucherInfo
                 .TrnProcessType = EnumClass.TransProcessEnum.Authorised_Transaction
-                If .InsertUpdateRecord(EnumClass.DataUpdateEnum.InsertData) Then
+                If .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert) Then
                     ' Cleared before the debit leg. .TrnAuto after the next insert is the number
                     ' the income-leak record is written against.
                     .TrnAuto = 0
@@ -54,7 +54,7 @@ Partial Public Class uDailyTransactions
                     .Particulars = "Advance Loan Recovery Charges For A/c:" & objLoanAdv.AcNo
                     ' Only the credit leg on the loan account carries the service-tax info.
                     .ServiceTaxVoucherInfo = ""
-                    If .InsertUpdateRecord(EnumClass.DataUpdateEnum.InsertData) Then
+                    If .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert) Then
                         ' Written only when both legs were inserted, and tied to the PL debit leg.
                         AddRecToIncomeLekage(1, .BranchCode, .TrnDate, .TrnAuto, objLoanAdv.AcNo, lngPlAcNo, .CrDr, .Particulars, EnumClass.enumProducts.LoanChargesReceivable, objLoanAdv.ChargesCommPattern, objLoanAdv.ChargesCommSubPattern, objLoanAdv.SysCalcCharges, objLoanAdv.Charges, objLoanAdv.Amount, 0)
                     End If
@@ -118,14 +118,14 @@ Partial Public Class uDailyTransactions
                     ' scroll and batch numbers.
                     .ScrollID = Me.ScrollID
                     .TDBatchNumber = TDBatchNumber
-                    If .InsertUpdateRecord(EnumClass.DataUpdateEnum.InsertData) Then
+                    If .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert) Then
                         .TrnAuto = 0
                         .AcNo = lngPlAcNo
                         .CrDr = EnumClass.CrDrEnum.Debit
                         .VoucherType = EnumClass.VoucherTypesEnum.Adjustment
                         .Particulars = "Loan Precloser Legal Charges For A/c:" & objLoanPreCloser.AcNo
                         .ServiceTaxVoucherInfo = ""
-                        If .InsertUpdateRecord(EnumClass.DataUpdateEnum.InsertData) Then
+                        If .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert) Then
                             ' Only the legal charges produce an income-leak record. The preclosure
                             ' pair below writes none.
                             AddRecToIncomeLekage(1, .BranchCode, .TrnDate, .TrnAuto, objLoanPreCloser.AcNo, lngPlAcNo, .CrDr, .Particulars, EnumClass.enumProducts.LoanPreCloserLegalCharges, objLoanPreCloser.ChargesCommPattern, objLoanPreCloser.ChargesCommSubPattern, objLoanPreCloser.SysCalcCharges, objLoanPreCloser.Charges, objLoanPreCloser.Amount, 0)
@@ -156,14 +156,14 @@ Partial Public Class uDailyTransactions
                     .TrnProcessType = EnumClass.TransProcessEnum.Authorised_Transaction
                     .ScrollID = Me.ScrollID
                     .TDBatchNumber = TDBatchNumber
-                    If .InsertUpdateRecord(EnumClass.DataUpdateEnum.InsertData) Then
+                    If .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert) Then
                         .TrnAuto = 0
                         .AcNo = lngGlNo
                         .CrDr = EnumClass.CrDrEnum.Debit
                         .VoucherType = EnumClass.VoucherTypesEnum.Adjustment
                         .Particulars = "Loan PreCloser Charges For A/c:" & objLoanPreCloser.AcNo
                         .ServiceTaxVoucherInfo = ""
-                        .InsertUpdateRecord(EnumClass.DataUpdateEnum.InsertData)
+                        .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                     End If
                 End If
             End With
@@ -196,7 +196,7 @@ Partial Public Class uDailyTransactions
                 ' Both the source module and the reprint code are OpenFD.
                 .ReprintCode = enumTransationModuleType.OpenFD
                 .TransactionCode = TransactionCode
-                Return .InsertUpdateRecord(EnumClass.DataUpdateEnum.InsertData)
+                Return .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
             End With
         Catch ex As Exception
             Throw VSTLError(ex, "ADDInFDReceiptPrintQueue", g_modName)
@@ -271,7 +271,7 @@ Partial Public Class uDailyTransactions
                 mvarEntryNode = pEntryNode
                 mvarAuthorisationNode = pAuthoNode
 
-                If InsertUpdateRecord(EnumClass.DataUpdateEnum.InsertData) Then
+                If InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert) Then
 
                     mvarAcNo = pPayableAcno
                     mvarTrnType = EnumClass.TrxType.GL_AC_NO_CASH_TRN
@@ -281,7 +281,7 @@ Partial Public Class uDailyTransactions
                     ' leg's text followed by " 1001".
                     mvarParticulars = mvarParticulars & " " & CStr(pAcno)
 
-                    If InsertUpdateRecord(EnumClass.DataUpdateEnum.InsertData) Then
+                    If InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert) Then
                         objBCTT = New bBCTTTransactions
                         With objBCTT
                             .Acno = pAcno
@@ -296,7 +296,7 @@ Partial Public Class uDailyTransactions
                             .TaxAmount = mvarAmount
                             .TaxPercent = TaxRate
                             .TrnDate = mvarTrnDate
-                            GenerateBCTTVouchers = .InsertUpdateRecord(EnumClass.DataUpdateEnum.InsertData)
+                            GenerateBCTTVouchers = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                         End With
                         objBCTT = Nothing
                     End If
@@ -391,7 +391,7 @@ Partial Public Class uDailyTransactions
                     .Particulars = "CPCS Margin Transfer For CPCS A/c No : " & CStr(lngCPCSNO)
                     .ServiceTaxVoucherInfo = ""
                     .TrnProcessType = EnumClass.TransProcessEnum.Authorised_Transaction
-                    If .InsertUpdateRecord(EnumClass.DataUpdateEnum.InsertData) Then
+                    If .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert) Then
                         ' The bill keeps the credit leg's reference, captured before objDT is
                         ' reused for the debit leg.
                         objCBills.PaymentDailyAuto = .TrnAuto
@@ -407,7 +407,7 @@ Partial Public Class uDailyTransactions
                         .ServiceTaxVoucherInfo = ""
                         ' The result is the debit leg's insert, and it stays False if the credit
                         ' leg fails. Either way the bill is still saved as paid below.
-                        GenerateCPCSTransactions = .InsertUpdateRecord(EnumClass.DataUpdateEnum.InsertData)
+                        GenerateCPCSTransactions = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
 
                     End If
 
@@ -418,7 +418,7 @@ Partial Public Class uDailyTransactions
                     .PaymentDate = mvarTrnDate
                     .PaymentNode = mAuthoNode
                     .PaymentOpr = mSupervisor
-                    .InsertUpdateRecord(EnumClass.DataUpdateEnum.ModifyData)
+                    .InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                 End With
 
             ElseIf Me.VoucherType = EnumClass.VoucherTypesEnum.CPCSRedemption Then
@@ -434,14 +434,14 @@ Partial Public Class uDailyTransactions
                 mOk = objCBills.GetIntDaysRateAmount(objCBills.AutoNo, mvarTrnDate, intIntDays, dblIntRate, dblInterest, strMessage)
 
                 If Not mOk Then
-                    objCBills.InsertUpdateRecord(EnumClass.DataUpdateEnum.ModifyData)
+                    objCBills.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                     ErrorStr = strMessage
                     Return False
                 End If
 
                 ' When no interest is due, the bill is saved as received and nothing is posted.
                 If dblInterest = 0 Then
-                    objCBills.InsertUpdateRecord(EnumClass.DataUpdateEnum.ModifyData)
+                    objCBills.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                     Return True
                 End If
 
@@ -450,7 +450,7 @@ Partial Public Class uDailyTransactions
                 ' Interest cannot be posted without the account type's interest-received GL, so
                 ' the call fails with Trn0633 after saving the bill.
                 If ObjActype.AccountType.InterestReceivedAccount = 0 Then
-                    objCBills.InsertUpdateRecord(EnumClass.DataUpdateEnum.ModifyData)
+                    objCBills.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                     ErrorStr = GetBusinessMessage(BusinessResource.TransResource, "Trn0633")
                     Return False
                 End If
@@ -480,7 +480,7 @@ Partial Public Class uDailyTransactions
                     .TrnProcessType = EnumClass.TransProcessEnum.Authorised_Transaction
                     .ScrollID = Me.ScrollID
                     .TDBatchNumber = TDBatchNumber
-                    If .InsertUpdateRecord(EnumClass.DataUpdateEnum.InsertData) Then
+                    If .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert) Then
                         objCBills.ReceiveDailyAuto = .TrnAuto
                         objCBills.ReceiveBranchCode = .BranchCode
                         objCBills.ReceiveScrollID = .ScrollID
@@ -494,10 +494,10 @@ Partial Public Class uDailyTransactions
                         .ServiceTaxVoucherInfo = ""
                         ' The result comes from the GL debit leg. The bill is saved after the pair
                         ' whatever the outcome.
-                        GenerateCPCSTransactions = .InsertUpdateRecord(EnumClass.DataUpdateEnum.InsertData)
+                        GenerateCPCSTransactions = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                     End If
                 End With
-                objCBills.InsertUpdateRecord(EnumClass.DataUpdateEnum.ModifyData)
+                objCBills.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
 
             End If
 

@@ -153,7 +153,7 @@ Partial Public Class uDailyTransactions
                     GenerateDailyDepoPaymentCommVouchers = False
                     Exit Function
                 Else
-                    .InsertUpdateRecord(DataUpdateEnum.EntryAuthorisation)
+                    .InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord)
                 End If
             End With
 
@@ -229,7 +229,7 @@ Partial Public Class uDailyTransactions
                     GenerateDailyDepoPaymentChargesVouchers = False
                     Exit Function
                 Else
-                    .InsertUpdateRecord(DataUpdateEnum.EntryAuthorisation)
+                    .InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord)
                 End If
 
                 ' The same object is reused for the credit leg, so amount, dates, scroll and batch
@@ -245,7 +245,7 @@ Partial Public Class uDailyTransactions
                     GenerateDailyDepoPaymentChargesVouchers = False
                     Exit Function
                 Else
-                    .InsertUpdateRecord(DataUpdateEnum.EntryAuthorisation)
+                    .InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord)
                 End If
 
             End With
@@ -349,7 +349,7 @@ Partial Public Class uDailyTransactions
                                     GenerateVoucherForLoanServiceCharge = False
                                     Exit Function
                                 Else
-                                    .InsertUpdateRecord(DataUpdateEnum.EntryAuthorisation)
+                                    .InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord)
                                 End If
 
                                 'if called for transfer then no need to generate pl voucher
@@ -368,7 +368,7 @@ Partial Public Class uDailyTransactions
                                         GenerateVoucherForLoanServiceCharge = False
                                         Exit Function
                                     Else
-                                        .InsertUpdateRecord(DataUpdateEnum.EntryAuthorisation)
+                                        .InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord)
                                     End If
                                 End If
                                 ' Recorded only after the debit, and the PL credit when not a
@@ -524,14 +524,14 @@ Partial Public Class uDailyTransactions
                 If .TrnType = 1 Then
                     .ScrollID = 0
                 End If
-                bSuccess = .InsertUpdateRecord(DataUpdateEnum.EntryAuthorisation)
+                bSuccess = .InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord)
 
                 .AcNo = Me.AcNo
                 .TrnType = 45
                 If .TrnType = 1 Then
                     .ScrollID = 0
                 End If
-                bSuccess = .InsertUpdateRecord(DataUpdateEnum.EntryAuthorisation)
+                bSuccess = .InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord)
                 If Me.CrDr = TransactionNatureEnum.Credit Then
                     ' The locker account record is loaded only when first needed and is kept on
                     ' Accounts for later calls.
@@ -546,7 +546,7 @@ Partial Public Class uDailyTransactions
                         If .TrnType = 1 Then
                             .ScrollID = 0
                         End If
-                        bSuccess = .InsertUpdateRecord(DataUpdateEnum.EntryAuthorisation)
+                        bSuccess = .InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord)
                     End If
                 End If
 
@@ -609,7 +609,7 @@ Partial Public Class uDailyTransactions
                 If .TrnType = 1 Then
                     .ScrollID = 0
                 End If
-                bSuccess = .InsertUpdateRecord(DataUpdateEnum.EntryAuthorisation)
+                bSuccess = .InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord)
 
             End With
 

@@ -188,7 +188,7 @@ Partial Public Class uDailyTransactions
                                         ' The account master is updated only after the history
                                         ' row is added, so a failed history insert leaves the
                                         ' account's categories as they were.
-                                        If dbrcate.InsertUpdateRecord(DataUpdateEnum.Add) Then
+                                        If dbrcate.InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                             empDt1.Rows(0)("RiskCategory") = dbrcate.NewDrRiskCategory
                                             empDt1.Rows(0)("RiskCategoryCr") = dbrcate.NewCrRiskCategory
 
@@ -301,7 +301,7 @@ Partial Public Class uDailyTransactions
                                         End If
                                     End If
                                     If (pblnMarkTransaction = True) Then
-                                        If dbrcate.InsertUpdateRecord(DataUpdateEnum.Add) Then
+                                        If dbrcate.InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                             empDt1.Rows(0)("RiskCategory") = dbrcate.NewDrRiskCategory
                                             empDt1.Rows(0)("RiskCategoryCr") = dbrcate.NewCrRiskCategory
 
@@ -402,7 +402,7 @@ Partial Public Class uDailyTransactions
                     DepMas.InterestPaid = 0
                 End If
 
-                DepMas.InsertUpdateRecord(DataUpdateEnum.Edited)
+                DepMas.InsertUpdateRecord(DataUpdateEnum.Update)
             End If
 
             ReverseInterestPaid = True

@@ -1,7 +1,7 @@
 Option Strict Off
 Option Explicit On
 
-Imports iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports iCBSData.DAL
 
 Partial Public Class uDailyTransactions
@@ -146,7 +146,7 @@ IsValidErr:
 			' IsPANNoReqd is only ever set to True here and is not cleared by this method.
 			If CrDr = Enums.EnumClass.TransactionNatureEnum.enmCash And VoucherType = Enums.EnumClass.VoucherTypesEnum.cCRVoucher Then
 				If TrnProcessType = Enums.EnumClass.TransProcessEnum.cEntered Then
-					If objBankParameters.PANNoRequired = Enums.EnumClass.YesNo.cYes Then
+					If objBankParameters.PANNoRequired = Enums.EnumClass.YesNoEnum.Yes Then
 						IsPANNoReqd = True
 					End If
 				End If

@@ -327,7 +327,7 @@ Partial Public Class uDailyTransactions
                                 ' Relies on enum order: natures up to CreditTransaction count as
                                 ' credits and higher values as debits. Here only credits to loan
                                 ' accounts get the balance short check.
-                                If mvarCrDr <= TransactionNatureEnum.CreditTransaction And .BaseType = BaseTypesEnum.cusAccountLoan Then
+                                If mvarCrDr <= TransactionNatureEnum.CreditTransaction And .BaseType = BaseTypeEnum.cusAccountLoan Then
                                     If Not (IsValidForBalanceShort(False)) Then
                                         isValid = False
                                     End If
@@ -339,7 +339,7 @@ Partial Public Class uDailyTransactions
                             ' two bank natures named below.
                             If mvarCrDr > TransactionNatureEnum.CreditTransaction Then
                                 'To stop the balance short validation for bankers payment post
-                                If ((BankNature = BankNatureEnum.StandardChartered Or BankNature = BankNatureEnum.MCoreCoOperativeBank) And (.BaseType = BaseTypesEnum.CusAccountMargin Or .BaseType = BaseTypesEnum.cusAccountLoan) And (mvarTrnType = TransactionTypeEnum.LoanIssueDue Or mvarTrnType = TransactionTypeEnum.LoanIssueWithMarginDue)) Then
+                                If ((BankNature = BankNatureEnum.StandardChartered Or BankNature = BankNatureEnum.MCoreCoOperativeBank) And (.BaseType = BaseTypeEnum.CusAccountMargin Or .BaseType = BaseTypeEnum.cusAccountLoan) And (mvarTrnType = TransactionTypeEnum.LoanIssueDue Or mvarTrnType = TransactionTypeEnum.LoanIssueWithMarginDue)) Then
                                 Else
                                     If Not (IsValidForBalanceShort(False)) Then
                                         isValid = False
@@ -358,7 +358,7 @@ Partial Public Class uDailyTransactions
                     Dim sPendingDocsMessage As String
                     ' The >= test relies on the same enum order as the credit and debit checks
                     ' above, so it covers every debit nature.
-                    If CrDr >= TransactionNatureEnum.TransferDebit And BankNature = BankNatureEnum.StandardChartered And Not (Accounts.BaseType = BaseTypesEnum.cusAccountRegular) Then
+                    If CrDr >= TransactionNatureEnum.TransferDebit And BankNature = BankNatureEnum.StandardChartered And Not (Accounts.BaseType = BaseTypeEnum.cusAccountRegular) Then
 
                         oDocReceiveMaster = New dDocumentReceiveMaster
                         sPendingDocsMessage = ""

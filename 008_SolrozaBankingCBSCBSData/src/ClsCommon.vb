@@ -98,7 +98,7 @@ Public MustInherit Class clsCommon
             ' The # prefix makes a SQL Server temporary table that exists only for the session
             ' that creates it; on Oracle the table is an ordinary one. The TerminalID suffix keeps
             ' terminals running at the same time from sharing a name.
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.DBTYPEMSSQL Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 processName = "#LoanOverDue" & TerminalID
             Else
                 processName = "LoanOverDue" & TerminalID
@@ -129,7 +129,7 @@ Public MustInherit Class clsCommon
             If lgDocRenewalDate Then
                 ' Oracle adds days with plain date + number, while SQL Server needs DATEADD, so
                 ' the same filter is written twice.
-                If DBType = Enums.EnumClass.DataBaseTypeEnum.DBTYPEORACLE Then
+                If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
                     StockRenewalLimitQry = " and (l.docrenewaldate is null or (l.docrenewaldate + nvl(a.limitgraceperiod,0)) >= '" & GetDateStringForSQL(mWorkingDate, False) & _
                                             "') and (l.renewaldate is null or (l.renewaldate + nvl(a.limitgraceperiod,0)) >='" & GetDateStringForSQL(mWorkingDate, False) & "') "
                     ' This filter is used only for the sanction date subquery and leaves out the
@@ -147,7 +147,7 @@ Public MustInherit Class clsCommon
             If lgStockRenewalDate Then
                 ' When a stock renewal date is set, the limit counts only if it is within grace
                 ' and todatint is null or zero.
-                If DBType = Enums.EnumClass.DataBaseTypeEnum.DBTYPEORACLE Then
+                If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
                     StockRenewalLimitQry = StockRenewalLimitQry & " AND (l.stockrenewaldate IS NULL or (l.stockrenewaldate + nvl(a.limitgraceperiod,0))>='" & GetDateStringForSQL(mWorkingDate, False) & "' and " & GetIsNullForSQL() & "(l.todatint,0)=0)) "
                     InspectionRenewalLimitQry = InspectionRenewalLimitQry & " AND (l.stockrenewaldate IS NULL or (l.stockrenewaldate + nvl(a.limitgraceperiod,0))>='" & GetDateStringForSQL(mWorkingDate, False) & "' and " & GetIsNullForSQL() & "(l.todatint,0)=0)) "
                 Else
@@ -157,7 +157,7 @@ Public MustInherit Class clsCommon
             End If
 
 
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.DBTYPEMSSQL Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 ' TotDue through LimitOverDue start as $0.00 money literals so the created table
                 ' gets money columns to hold the results. The blank literal sets the width of
                 ' Remarks. An empty DrInterestApplDate falls back to the working date. DueFrom is
@@ -210,7 +210,7 @@ Public MustInherit Class clsCommon
                 End If
                 mSqlStr = mSqlStr & " ORDER BY M.Acno"
 
-            ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.DBTYPEORACLE Then
+            ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
                 ' The Oracle text builds the table with CREATE TABLE AS and uses nvl, so null
                 ' amounts are already 0 when read.
                 mSqlStr = "create table " & processName & " as  SELECT m.Acno,m.customernumber as custno,m.Actype,m.currencycode,m.Name,m.Ledger,b.clearbalance as rbal,nvl(b.pendingclg,0) as pclg," & _
@@ -246,7 +246,7 @@ Public MustInherit Class clsCommon
                 dtOverdue = New DataTable
                 ' The # table lasts only for its session, so the create, the read and the key
                 ' change must share that session.
-                If DBType = Enums.EnumClass.DataBaseTypeEnum.DBTYPEMSSQL Then
+                If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     ExecuteQuery(mSqlStr, False, 180) ' for sql
                     dtOverdue = OpenDataTable("select * from " & processName, processName, False)
                     mSqlStr = " alter table " & processName & " add constraint  Pk_Key_" & processName & "  PRIMARY KEY (acno)" ' for sql
@@ -546,7 +546,7 @@ Checked:
             ' table lives on. A failed write-back returns False by jumping past the True
             ' assignment.
             If CreateTable Then
-                If DBType = Enums.EnumClass.DataBaseTypeEnum.DBTYPEMSSQL Then
+                If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     If UpdateDataTableOpenConn(dtOverdue) = False Then
                         Loan_OverDue_Calculation_Table = False
                         GoTo ExitPoint
@@ -654,7 +654,7 @@ ExitPoint:
             oSql = New clsSqlParser
             oSql.RDBMSType = DBaseName()
 
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.DBTYPEMSSQL Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 processName = "#LoanOverDue" & TerminalID
             Else
                 processName = "LoanOverDue" & TerminalID
@@ -675,7 +675,7 @@ ExitPoint:
             odParam.GetDPChekingDetails(lgDocRenewalDate, lgStockRenewalDate, lnDPNumOfMonths)
 
             If lgDocRenewalDate Then
-                If DBType = Enums.EnumClass.DataBaseTypeEnum.DBTYPEORACLE Then
+                If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
                     StockRenewalLimitQry = " and (l.docrenewaldate is null or (l.docrenewaldate + nvl(a.limitgraceperiod,0)) >= '" & GetDateStringForSQL(mWorkingDate, False) & _
                                             "') and (l.renewaldate is null or (l.renewaldate + nvl(a.limitgraceperiod,0)) >='" & GetDateStringForSQL(mWorkingDate, False) & "') "
                     InspectionRenewalLimitQry = " and (l.docrenewaldate is null or (l.docrenewaldate + nvl(a.limitgraceperiod,0)) >= '" & GetDateStringForSQL(mWorkingDate, False) & "')"
@@ -689,7 +689,7 @@ ExitPoint:
 
             'Stock Renewal Date
             If lgStockRenewalDate Then
-                If DBType = Enums.EnumClass.DataBaseTypeEnum.DBTYPEORACLE Then
+                If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
                     StockRenewalLimitQry = StockRenewalLimitQry & " AND (l.stockrenewaldate IS NULL or (l.stockrenewaldate + nvl(a.limitgraceperiod,0))>='" & GetDateStringForSQL(mWorkingDate, False) & "' and " & GetIsNullForSQL() & "(l.todatint,0)=0)) "
                     InspectionRenewalLimitQry = InspectionRenewalLimitQry & " AND (l.stockrenewaldate IS NULL or (l.stockrenewaldate + nvl(a.limitgraceperiod,0))>='" & GetDateStringForSQL(mWorkingDate, False) & "' and " & GetIsNullForSQL() & "(l.todatint,0)=0)) "
                 Else
@@ -699,7 +699,7 @@ ExitPoint:
             End If
 
 
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.DBTYPEMSSQL Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 mSqlStr = "SELECT m.Acno,m.customernumber as custno,m.Actype,m.currencycode,m.Name,m.Ledger,b.clearbalance as rbal,isnull(b.pendingclg,0) as pclg," & _
                                 "isnull(b.InterestInd7 + b.PenalInterestInd7,0) as unDebitInt, " & _
                                 " (select top 1 rate1 from intratemaster where acno = m.acno and '" & CDate(mWorkingDate).ToString(SQLDATEFORMAT(False)) & "' between startingdate and endingdate and ratetype =2 order by startingdate,endingdate desc) as intratedr, " & _
@@ -736,7 +736,7 @@ ExitPoint:
                 End If
                 mSqlStr = mSqlStr & " ORDER BY M.Acno"
 
-            ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.DBTYPEORACLE Then
+            ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
                 mSqlStr = "create table " & processName & " as  SELECT m.Acno,m.customernumber as custno,m.Actype,m.currencycode,m.Name,m.Ledger,b.clearbalance as rbal,nvl(b.pendingclg,0) as pclg," & _
                     "nvl(b.InterestInd7,0) + nvl(b.PenalInterestInd7,0) as unDebitInt, " & _
                     " (select rate1 from (select rate1,startingdate,endingdate,acno from intratemaster where '" & GetDateStringForSQL(mWorkingDate, False) & "' between startingdate and endingdate  and ratetype =2 order by startingdate,endingdate desc) where acno = m.acno and rownum <2) as intratedr, " & _
@@ -767,7 +767,7 @@ ExitPoint:
 
             If CreateTable Then
                 DtLoanOverDue = New System.Data.DataTable
-                If DBType = Enums.EnumClass.DataBaseTypeEnum.DBTYPEMSSQL Then
+                If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     ExecuteQuery(mSqlStr, False, 360) ' for sql
                     DtLoanOverDue = OpenDataTable("select * from " & processName, processName, False)
                     mSqlStr = " alter table " & processName & " add constraint  Pk_Key_" & processName & "  PRIMARY KEY (acno)" ' for sql
@@ -779,7 +779,7 @@ ExitPoint:
                     ExecuteQuery(mSqlStr, True, 180)
                 End If
             Else
-                If DBType = Enums.EnumClass.DataBaseTypeEnum.DBTYPEMSSQL Then
+                If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     DtLoanOverDue = OpenDataTable(mSqlStr, processName, False)
                 Else
                     DtLoanOverDue = OpenDataTable(mSqlStr, processName, True)
@@ -792,7 +792,7 @@ ExitPoint:
             ' CreateTable to have built it.
             If DtLoanOverDue.Rows.Count > 0 Then
 
-                If DBType = Enums.EnumClass.DataBaseTypeEnum.DBTYPEMSSQL Then
+                If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     mSqlStr = "update " & processName & " set DuePrinciple = isnull(DuePrinciple,0)," & _
                            "DueInterest=isnull(DueInterest,0)," & _
                            "DueCharges=isnull(DueCharges,0), " & _

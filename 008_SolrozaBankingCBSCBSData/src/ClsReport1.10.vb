@@ -108,7 +108,7 @@ Partial Public Class ClsReport1
             mSql = "select a.PartyReturnDate, a.DueDate, a.DraweeName as SenderName,(" & strName & "(a.Draweeaddress1,'') "
             ' strName holds the database's null-replacement function name. Address parts are
             ' joined with || on Oracle and + elsewhere.
-            If DBType = EnumClass.DataBaseTypeEnum.Database_Oracle Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 mSql = mSql & "  || ' ' || " & strName & "(a.Draweeaddress2,'') || ' ' || " & strName & "(a.Draweeaddress3,'')) "
 
             Else

@@ -168,7 +168,7 @@ Partial Public Class ClsReport1
             ' opening balance, or 0. Example: no row on the 10th but rows on the 12th and 15th
             ' gives the 12th's opening balance. The limitStatus column shows 'Operative' for
             ' status 0 or null and 'Closed' for 9; any other status gives null.
-            If DBType = EnumClass.DataBaseTypeEnum.DBTypeOracle Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 strQuery = " select distinct l.acno,l.Reviewdate,l.NextReviewdate, " & DisplayType & " as DisplayType, a.alphacode as actype, m.name, l.limitnumber, l.amount, l.sanctiondate, " _
                         & " l.effectivedate, l.renewaldate, l.stockvalue, l.stockeffectivedate, " _
                         & " l.stockfreq, l.stockrenewaldate, l.margin, l.documentdate, l.doceffectivedate, " _

@@ -78,7 +78,7 @@ Partial Public Class ClsReport1
             If mStartDate = mEndDate And mStartDate = mWorkingDate Then _
                 TrnTable = "DailyTransactions"
 
-            If (DBType = EnumClass.DataBaseTypeEnum.OracleDataBase) Then
+            If (DBType = EnumClass.DataBaseTypeEnum.ORACLE) Then
                 ' The first balances row inside the period supplies the opening balance. If there
                 ' is none, the first row after the period is used instead.
                 strSQL.Append(" with inline1 as (SELECT acno,openingbalance FROM balances Where trndate BETWEEN '" & mStart & "' AND '" & mEnd & "' order by trndate),   ")
@@ -88,7 +88,7 @@ Partial Public Class ClsReport1
             strSQL.Append(" select a.acno,b.alphacode,a.name,a.openingdate,a1.limit,c.descr as acstatus, ")
 
             Select Case DBType
-                Case EnumClass.DataBaseTypeEnum.OracleDataBase
+                Case EnumClass.DataBaseTypeEnum.ORACLE
                     ' This is the opening-balance fallback order. It takes the earliest balance in
                     ' the period, then the earliest after it, then clearbalance + pendingclg +
                     ' accumulatedint from accountmaster. ROWNUM < 2 relies on the ordered inline
@@ -96,7 +96,7 @@ Partial Public Class ClsReport1
                     strSQL.Append(" (SELECT NVL ((SELECT openingbalance FROM inline1 WHERE inline1.acno = am.acno AND ROWNUM < 2),")
                     strSQL.Append(" NVL ((SELECT openingbalance  FROM inline2 WHERE inline2.acno = am.acno AND ROWNUM < 2),NVL (am.clearbalance, 0) ")
                     strSQL.Append(" + NVL (am.pendingclg, 0) + NVL (am.accumulatedint, 0))) FROM accountmaster am WHERE am.acno = a.acno) opBAL, ")
-                Case EnumClass.DataBaseTypeEnum.SQLServerDataBase
+                Case EnumClass.DataBaseTypeEnum.SQLSERVER
                     strSQL.Append(" (select isnull((select top 1 b.openingbalance from balances b where b.acno=am.acno and b.trndate between '" & mStart & "' AND '" & mEnd & "' order by b.trndate),  ")
                     strSQL.Append("  isnull((select top 1 b.openingbalance from balances b where b.acno=am.acno  and b.trndate > '" & mEnd & "' order by b.trndate), ")
                     strSQL.Append(" isnull(am.clearbalance,0)+isnull(am.pendingclg,0)+isnull(am.accumulatedint,0)))  from accountmaster am where am.acno=a.acno) opBAL, ")

@@ -234,7 +234,7 @@ Partial Public Class ClsReport1
                 ' clearbalance is the closing balance on the account's opening date, limited to
                 ' one row per account and 0 when null.
                 Select Case DBType
-                    Case DatabaseTypeEnum.SQL
+                    Case DatabaseTypeEnum.SQLSERVER
                         SQL = SQL & " ( select top 1 isnull(closingbalance,0) from balances where acno = a.acno and trndate = a.openingdate) clearbalance "
                     Case DatabaseTypeEnum.Oracle
                         SQL = SQL & " ( select nvl(closingbalance,0) from balances where acno = a.acno and trndate = a.openingdate and rownum < 2) clearbalance "

@@ -124,7 +124,7 @@ Partial Public Class ClsReport1
             End If
             ' This per-terminal name is shared by both live queries. On SQL Server the # makes it
             ' a session temp table.
-            If DBType = Enums.DataBaseTypeEnum.SqlServer Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SqlServer Then
                 tmpLoanOD = "#LoanOverDue" & TerminalId
             Else
                 tmpLoanOD = "LoanOverDue" & TerminalId
@@ -146,7 +146,7 @@ Partial Public Class ClsReport1
                                                       PenalInterestInd7, LimitClause, mWorkingDate, TerminalId, True, odIntSinceMonths) Then Exit Function
 
             Else
-                If DBType = Enums.DataBaseTypeEnum.Oracle Then
+                If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                     ' The name is made unique from the time, a random part of 0 to 999 and the
                     ' terminal, then dropped if present. This is a real table on Oracle and is
                     ' removed again in Finally.
@@ -192,7 +192,7 @@ Partial Public Class ClsReport1
             ' counts only if each renewal date plus the account type's grace days is not before
             ' the working date; stock renewal also needs todatint 0. Null dates always pass.
             ' Oracle adds days to the date directly, and SQL Server uses DATEADD.
-            If DBType = Enums.DataBaseTypeEnum.Oracle Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                 If chkDocDate Then
                     LimitCondSql = " and (docrenewaldate is null or docrenewaldate + nvl(at.limitgraceperiod,0) >= '" & GetDateStringForSQL(mWorkingDate, False) & "') and (renewaldate is null or (renewaldate + nvl(at.limitgraceperiod,0) )>='" & GetDateStringForSQL(mWorkingDate, False) & "') "
                 End If
@@ -432,7 +432,7 @@ Partial Public Class ClsReport1
             ' live mode it also carries the rbal < 0 condition.
             SqlStr = SqlStr & SqlCrite & " order by l.acno"
             AddToLog("GetLoanOverDue", SqlStr)
-            If DBType = Enums.DataBaseTypeEnum.SqlServer Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SqlServer Then
                 tmpTable = OpenDataTable(SqlStr, "", False)
             Else
                 tmpTable = OpenDataTable(SqlStr, "", True)
@@ -481,7 +481,7 @@ Partial Public Class ClsReport1
             ' If GetReport fails, Nothing comes back with blnData as the caller passed it, as on
             ' the early Exit Function paths. An empty result sets blnData False before any data
             ' source is bound.
-            If m_Report.GetReport(RepId, Enums.RptFileTypeEnum.rpt, True) Then
+            If m_Report.GetReport(RepId, Enums.EnumClass.RptFileTypeEnum.rpt, True) Then
                 If tmpTable.Rows.Count <= 0 Then
                     blnData = False
                     Return Nothing
@@ -540,7 +540,7 @@ Partial Public Class ClsReport1
             If tmpOD.Trim.Length <> 0 Then
                 DropTableExist(tmpOD, True)
             End If
-            If Not (DBType = Enums.DataBaseTypeEnum.SqlServer) Then
+            If Not (DBType = Enums.EnumClass.DataBaseTypeEnum.SqlServer) Then
                 DropTableExist(tmpLoanOD, True)
             Else
                 cnClose()

@@ -1,5 +1,5 @@
 Imports CrystalDecisions.CrystalReports.Engine
-Imports CBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports System.Web
 Imports System.Text
 Imports VB = Microsoft.VisualBasic

@@ -104,7 +104,7 @@ Partial Public Class ClsReport1
                     ' The casts are used only in the combined query. They give both halves of the
                     ' UNION the same IssuePlace type, because PlaceIncorporated and
                     ' PassportIssuePlace are separate columns.
-                    If DBType = DataBaseTypeEnum.Oralce Then
+                    If DBType = DataBaseTypeEnum.ORACLE Then
                         sIssuePlac = "cast(c.PlaceIncorporated as nvarchar2(100))"
                         sIssuePlacPass = "cast(c.PassportIssuePlace as nvarchar2(100))"
                     Else
@@ -278,7 +278,7 @@ Partial Public Class ClsReport1
                     ' XML PATH builds ",A,B" and STUFF removes the first character, giving "A,B".
                     ' A null remark becomes an empty entry. Other database types get no remarks
                     ' column.
-                    If DBType = DataBaseTypeEnum.SQL Then
+                    If DBType = DataBaseTypeEnum.SQLSERVER Then
                         sStrSql.Append(" ,(select stuff((select ',' + isnull(remarks,'') from Customerremarks c1 where c1.custno = a.code for xml  path('')),1,1,'')) remarks ")
                     End If
 

@@ -15,7 +15,7 @@ Partial Public Class ClsReport1
             Dim mSql As String
             ' Both branches must return the same columns in the same order, because the report
             ' binds to them. Oracle uses nvl and || where the other database uses isnull and +.
-            If DBType = DataBaseTypeEnum.OraClient Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
                 ' BETWEEN includes both ends, so a start number above the end number returns no
                 ' rows.
                 mSql = "Select Distinct Adv.Acno, Adv.SecurityCode, Adv.SecurityId, " & _
@@ -48,7 +48,7 @@ Partial Public Class ClsReport1
 
             ' Documents are matched only by the security number range, without the status filters
             ' of the first query.
-            If DBType = DataBaseTypeEnum.OraClient Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
                 mSql = "Select A.Acno, " & _
                 " nvl(UnitsofMeasure1,'') || nvl(UnitsofMeasure2,'') " & _
                 " as Units, DM.Description ,DRM.SecurityId " & _

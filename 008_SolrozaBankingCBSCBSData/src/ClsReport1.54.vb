@@ -1,7 +1,7 @@
 #Region "Imports..."
 Imports System.Data.OracleClient
 Imports System.Transactions
-Imports CBSEnums.Enums
+Imports Solroza.Banking.CBS.Enums
 Imports Solroza.Banking.CBS.Enums.EnumClass
 Imports System.Text
 Imports System.Math

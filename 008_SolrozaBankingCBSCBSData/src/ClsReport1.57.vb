@@ -3,7 +3,7 @@ Option Explicit On
 Imports Microsoft.VisualBasic
 Imports System.Data
 Imports System.Data.OracleClient
-Imports iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports System
 Imports Solroza.Banking.CBS.Enums
 

@@ -71,12 +71,12 @@ Partial Public Class ClsReport1
             ' unchanged.
             If mStartAcNo > mEndAcNo Then Return Nothing
             Select Case DBType
-                Case DataBaseTypeEnum.OracleClient
+                Case DataBaseTypeEnum.ORACLE
                     ' The work table name comes from the time of day, e.g. 2:05:09.37 PM gives
                     ' "tmpSign14050937PM". On Oracle this is a real table that is dropped in the
                     ' Finally block. On SQL Server the leading # makes it a session temp table.
                     TableSignature = "tmpSign" & Now.ToString("HHmmssfftt")
-                Case DataBaseTypeEnum.SQLClient
+                Case DataBaseTypeEnum.SQLSERVER
                     TableSignature = "#tmpSign" & Now.ToString("HHmmssfftt")
             End Select
 
@@ -88,7 +88,7 @@ Partial Public Class ClsReport1
                 If Accust = 0 Then
                     mSqlQuery = ""
                     Select Case DBType
-                        Case DataBaseTypeEnum.OracleClient
+                        Case DataBaseTypeEnum.ORACLE
                             mSqlQuery = "Create Table " & TableSignature & " as "
                     End Select
                     ' This first statement creates the work table (CREATE TABLE AS on Oracle,
@@ -96,16 +96,16 @@ Partial Public Class ClsReport1
                     ' list fixes the column types, which is why acno is cast to numeric(15): every
                     ' later Insert adds its rows to that column.
                     mSqlQuery = mSqlQuery & " select ctt.branchcode,cast(ctt.code as numeric(15)) as  acno ,ctt.name,case when cu.Photo is null then 'No' else 'Yes' end as photo,case  when cu.sign is null then 'No' else 'Yes' end as sign,'CUSTOMER' as Alphacode,'CUS' as currencyCode  " _
-               & IIf(DBType = DataBaseTypeEnum.SQLClient, " into " & TableSignature & " ", " ") _
+               & IIf(DBType = DataBaseTypeEnum.SQLSERVER, " into " & TableSignature & " ", " ") _
                & " from customer  ctt " _
                & " inner join customersignatures cu on ctt.code =cu.custno and  " & GetIsNullForSQL() & "(cu.status,0) <> 9 " _
                & " where  ctt.code between " & mStartAcNo & " and " & mEndAcNo & " and " & GetIsNullForSQL() & "(ctt.status,0) <> 9  " _
                & " " & mWhereQ & " and ctt.basetype in (1,2,5) " & mCusBrCodeQry & " "
 
                     Select Case DBType
-                        Case DataBaseTypeEnum.OracleClient
+                        Case DataBaseTypeEnum.ORACLE
                             ExecuteQuery(mSqlQuery, True, 180)
-                        Case DataBaseTypeEnum.SQLClient
+                        Case DataBaseTypeEnum.SQLSERVER
                             ExecuteQuery(mSqlQuery, False, 180)
                     End Select
 
@@ -116,9 +116,9 @@ Partial Public Class ClsReport1
                         mSqlQuery = " Insert Into " & TableSignature & " select ctt.branchcode,ctt.code as  acno ,ctt.name,'No' as photo,'No' as sign,'CUSTOMER' as Alphacode,'CUS' as currencyCode  from customer  ctt " _
                & " where  ctt.code between " & mStartAcNo & " and " & mEndAcNo & "  and ctt.basetype in (1,2,5) and " & GetIsNullForSQL() & "(ctt.status,0) <> 9  " & mCusBrCodeQry & "  and ctt.code not in (select custno from customersignatures cu where " & GetIsNullForSQL() & "(cu.status,0) <> 9 ) "
                         Select Case DBType
-                            Case DataBaseTypeEnum.OracleClient
+                            Case DataBaseTypeEnum.ORACLE
                                 ExecuteQuery(mSqlQuery, True, 180)
-                            Case DataBaseTypeEnum.SQLClient
+                            Case DataBaseTypeEnum.SQLSERVER
                                 ExecuteQuery(mSqlQuery, False, 180)
                         End Select
                     End If
@@ -134,9 +134,9 @@ Partial Public Class ClsReport1
                & " inner join accounttype act on a.actype =act.code  and a.currencycode =act.currencycode " _
                & " where ctt.basetype in (3,4,6) and  ctt.code between " & mStartAcNo & " and " & mEndAcNo & "  and " & GetIsNullForSQL() & "(a.status,0) <> 9   " & mWhereQ & "  " & mBrCodeQry & "  "
                     Select Case DBType
-                        Case DataBaseTypeEnum.OracleClient
+                        Case DataBaseTypeEnum.ORACLE
                             ExecuteQuery(mSqlQuery, True, 180)
-                        Case DataBaseTypeEnum.SQLClient
+                        Case DataBaseTypeEnum.SQLSERVER
                             ExecuteQuery(mSqlQuery, False, 180)
                     End Select
 
@@ -146,9 +146,9 @@ Partial Public Class ClsReport1
                    & " inner join accounttype act on a.actype = act.code " _
                    & " where ctt.basetype in (3,4,6) and  ctt.code between " & mStartAcNo & " and " & mEndAcNo & "  and a.acno not in (select acno from signatures where acno is not null) and " & GetIsNullForSQL() & "(a.status,0) <> 9  " & mBrCodeQry
                         Select Case DBType
-                            Case DataBaseTypeEnum.OracleClient
+                            Case DataBaseTypeEnum.ORACLE
                                 ExecuteQuery(mSqlQuery, True, 180)
-                            Case DataBaseTypeEnum.SQLClient
+                            Case DataBaseTypeEnum.SQLSERVER
                                 ExecuteQuery(mSqlQuery, False, 180)
                         End Select
                     End If
@@ -156,23 +156,23 @@ Partial Public Class ClsReport1
                 ElseIf Accust = 1 Then
                     mSqlQuery = ""
                     Select Case DBType
-                        Case DataBaseTypeEnum.OracleClient
+                        Case DataBaseTypeEnum.ORACLE
                             mSqlQuery = "Create Table " & TableSignature & " as "
                     End Select
                     ' In account mode the range applies to account numbers. Customers with
                     ' basetype 1, 2 or 5 get one row per account, but the photo and sign flags
                     ' still come from the customer's own signature record.
                     mSqlQuery = mSqlQuery & " select ctt.branchcode,cast(ab.acno as numeric(15)) as  acno ,ctt.name,case when cu.Photo is null then 'No' else 'Yes' end as photo,case  when cu.sign is null then 'No' else 'Yes' end as sign,at.alphacode as Alphacode,at.currencycode as currencyCode  " _
-               & IIf(DBType = DataBaseTypeEnum.SQLClient, " into " & TableSignature & " ", " ")
+               & IIf(DBType = DataBaseTypeEnum.SQLSERVER, " into " & TableSignature & " ", " ")
 
                     mSqlQuery = mSqlQuery & " from accounts ab inner join customer  ctt on ab.customernumber = ctt.code  and ab.AcNo between " & mStartAcNo & " and " & mEndAcNo & " and ab.status<>9 " _
                & " inner join accounttype at on ab.basetype = at.basetype and ab.actype = at.code and ab.currencycode = at.currencycode " _
                & " inner join customersignatures cu on ctt.code =cu.custno and  " & GetIsNullForSQL() & "(cu.status,0) <> 9 " _
                & " where ctt.code = ab.customernumber and " & GetIsNullForSQL() & "(ctt.status,0) <> 9   " & mWhereQ & " and ctt.basetype in (1,2,5) " & mCusBrCodeQry & "  "
                     Select Case DBType
-                        Case DataBaseTypeEnum.OracleClient
+                        Case DataBaseTypeEnum.ORACLE
                             ExecuteQuery(mSqlQuery, True, 180)
-                        Case DataBaseTypeEnum.SQLClient
+                        Case DataBaseTypeEnum.SQLSERVER
                             ExecuteQuery(mSqlQuery, False, 180)
                     End Select
 
@@ -182,9 +182,9 @@ Partial Public Class ClsReport1
                    & " inner join accounttype at on ab.basetype = at.basetype and ab.actype = at.code and ab.currencycode = at.currencycode " _
                    & " where ctt.code = ab.customernumber and ctt.basetype in (1,2,5) and " & GetIsNullForSQL() & "(ctt.status,0) <> 9  " & mCusBrCodeQry & "  and ctt.code not in (select custno from customersignatures cu where " & GetIsNullForSQL() & "(cu.status,0) <> 9 ) "
                         Select Case DBType
-                            Case DataBaseTypeEnum.OracleClient
+                            Case DataBaseTypeEnum.ORACLE
                                 ExecuteQuery(mSqlQuery, True, 180)
-                            Case DataBaseTypeEnum.SQLClient
+                            Case DataBaseTypeEnum.SQLSERVER
                                 ExecuteQuery(mSqlQuery, False, 180)
                         End Select
                     End If
@@ -197,9 +197,9 @@ Partial Public Class ClsReport1
                & " where c.basetype in (3,4,6) and  a.acno between " & mStartAcNo & " and " & mEndAcNo & "  and " & GetIsNullForSQL() & "(a.status,0) <> 9   " & mWhereQ & "  " & mBrCodeQry & "  "
 
                     Select Case DBType
-                        Case DataBaseTypeEnum.OracleClient
+                        Case DataBaseTypeEnum.ORACLE
                             ExecuteQuery(mSqlQuery, True, 180)
-                        Case DataBaseTypeEnum.SQLClient
+                        Case DataBaseTypeEnum.SQLSERVER
                             ExecuteQuery(mSqlQuery, False, 180)
                     End Select
 
@@ -210,9 +210,9 @@ Partial Public Class ClsReport1
                    & " where c.basetype in (3,4,6) and  a.acno between " & mStartAcNo & " and " & mEndAcNo & "  and a.acno not in (select acno from signatures where acno is not null) and " & GetIsNullForSQL() & "(a.status,0) <> 9  " & mBrCodeQry
 
                         Select Case DBType
-                            Case DataBaseTypeEnum.OracleClient
+                            Case DataBaseTypeEnum.ORACLE
                                 ExecuteQuery(mSqlQuery, True, 180)
-                            Case DataBaseTypeEnum.SQLClient
+                            Case DataBaseTypeEnum.SQLSERVER
                                 ExecuteQuery(mSqlQuery, False, 180)
                         End Select
                     End If
@@ -301,9 +301,9 @@ Partial Public Class ClsReport1
             ' table is not left behind.
             blnUseSignServer = False
             Select Case DBType
-                Case DataBaseTypeEnum.OracleClient
+                Case DataBaseTypeEnum.ORACLE
                     DropTableExist(TableSignature, True)
-                Case DataBaseTypeEnum.SQLClient
+                Case DataBaseTypeEnum.SQLSERVER
                     cnClose()
             End Select
 

@@ -36,7 +36,7 @@ Partial Public Class ClsReport2
             If clsCallReport.GetReport(126, RptFileTypeEnum.Crystal, True) = True Then
 
                 '---Deposit Open
-                If DBType = DataBaseTypeEnum.OracleDB Then
+                If DBType = DataBaseTypeEnum.ORACLE Then
                     ' A new command is built for each call, so parameters from one query are never
                     ' carried into the next.
                     cmdOracle = New OracleCommand
@@ -69,7 +69,7 @@ Partial Public Class ClsReport2
 
                     '-- Join Names
 
-                    If DBType = DataBaseTypeEnum.OracleDB Then
+                    If DBType = DataBaseTypeEnum.ORACLE Then
                         cmdOracle = New OracleCommand
                         ' SubCode picks which set the sub-procedure returns: 1 joint names, 2
                         ' guardians, 3 remarks, 4 nominees. These calls pass only the branch codes
@@ -89,7 +89,7 @@ Partial Public Class ClsReport2
                         params = Nothing
                     End If
 
-                    If DBType = DataBaseTypeEnum.OracleDB Then
+                    If DBType = DataBaseTypeEnum.ORACLE Then
                         cmdOracle = New OracleCommand
                         cmdOracle.Parameters.Add("p_SubCode", OracleType.Number).Value = 2
                         cmdOracle.Parameters.Add("p_branchcode", OracleType.Number).Value = mBranchCode
@@ -106,7 +106,7 @@ Partial Public Class ClsReport2
                         params = Nothing
                     End If
 
-                    If DBType = DataBaseTypeEnum.OracleDB Then
+                    If DBType = DataBaseTypeEnum.ORACLE Then
                         cmdOracle = New OracleCommand
                         cmdOracle.Parameters.Add("p_SubCode", OracleType.Number).Value = 3
                         cmdOracle.Parameters.Add("p_branchcode", OracleType.Number).Value = mBranchCode
@@ -123,7 +123,7 @@ Partial Public Class ClsReport2
                         params = Nothing
                     End If
 
-                    If DBType = DataBaseTypeEnum.OracleDB Then
+                    If DBType = DataBaseTypeEnum.ORACLE Then
                         cmdOracle = New OracleCommand
                         cmdOracle.Parameters.Add("p_SubCode", OracleType.Number).Value = 4
                         cmdOracle.Parameters.Add("p_branchcode", OracleType.Number).Value = mBranchCode

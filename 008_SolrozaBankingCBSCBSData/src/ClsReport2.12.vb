@@ -57,7 +57,7 @@ Partial Public Class ClsReport2
                 strWhereBal = " where clearbalance < " & lSlab & ""
             End If
             'TempDiGC
-            If DBType = DataBaseTypeEnum.dbOracle Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
                 ' On Oracle this is a real table, so any table left with the same name is dropped
                 ' first. The name joins the time (12-hour hhmmss), a random 0-999 and the terminal
                 ' id. For example, 02:15:30 with 427 on terminal 5 gives TempDiGC0215304275.
@@ -74,7 +74,7 @@ Partial Public Class ClsReport2
             ' are read straight from accounts and balances. Kind 14 also goes this way, and none
             ' of the Select Case branches below adds a kind filter for it.
             If mBaseType = 7 Or mBaseType = 8 Or mBaseType = 9 Or mBaseType = 10 Or mBaseType = 14 Or mBaseType = 16 Then
-                If DBType = DataBaseTypeEnum.dbOracle Then
+                If DBType = DataBaseTypeEnum.ORACLE Then
                     ' Balance per account = deposit - part withdrawals + interest - interest paid
                     ' - cumulative tax, with NULLs as 0. For example, 100000 - 20000 + 5000 - 3000
                     ' - 500 = 81500. A closed deposit (status 9) still counts if it closed between
@@ -147,7 +147,7 @@ Partial Public Class ClsReport2
                     lStra = lStra & " group by c.alphacode,c.accountname,a.acno,a.name,c.CurrencyCode"
                     lStra = lStra & " order by c.alphacode,a.acno,c.CurrencyCode "
                 End If
-                If DBType = DataBaseTypeEnum.dbOracle Then
+                If DBType = DataBaseTypeEnum.ORACLE Then
                     Call ExecuteQuery(lStra, True, 180)
                 Else
                     Call ExecuteQuery(lStra, False, 180)

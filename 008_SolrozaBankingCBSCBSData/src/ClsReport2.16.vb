@@ -34,7 +34,7 @@ Partial Public Class ClsReport2
 
             ' The same temp table name is used by the SELECT INTO, by the join on balances and by
             ' every drop, so all of them must agree on this value.
-            If DBType = EnumClass.DataBaseTypeEnum.Ole Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 TRNDATESTR = "#Temp1"
             Else
                 TRNDATESTR = "Temp1"
@@ -227,7 +227,7 @@ Partial Public Class ClsReport2
                     ' pclg forced to 0. Here an account with no balance row gets NULL. The
                     ' interest branch turns that NULL into 0.
                     If bIsFiltered = True Then
-                        If DBType = EnumClass.DataBaseTypeEnum.Ole Then
+                        If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                             ' For each database type, the same flag is passed to ExecuteQuery,
                             ' OpenDataTable and DropTableExist on the temp table. Keep them in
                             ' step when changing one.
@@ -240,7 +240,7 @@ Partial Public Class ClsReport2
                                        & "from " & TRNDATESTR & " a Left Outer Join balances b on (a.acno = b.acno and b.TrnDate = '" & GetDateStringForSQL(Trndate, False) & "') "
                     End If
                     AddToLog("GetFallBack-" & mBDW, mSql)
-                    If DBType = EnumClass.DataBaseTypeEnum.Ole Then
+                    If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                         dt = OpenDataTable(mSql, "", False)
                         If bIsFiltered = True Then
                             DropTableExist(TRNDATESTR, False)
@@ -286,7 +286,7 @@ Partial Public Class ClsReport2
             ElseIf mBDW = 3 Then
                 If (blnReterival = True) Then
                     If bIsFiltered = True Then
-                        If DBType = EnumClass.DataBaseTypeEnum.Ole Then
+                        If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                             ExecuteQuery(mSql, False, 180)
                         Else
                             ExecuteQuery(mSql, True, 180)
@@ -296,7 +296,7 @@ Partial Public Class ClsReport2
                                        & "from " & TRNDATESTR & " a Left Outer Join balances b on (a.acno = b.acno and b.TrnDate = '" & GetDateStringForSQL(Trndate, False) & "') "
                     End If
                     AddToLog("GetFallBack-" & mBDW, mSql)
-                    If DBType = EnumClass.DataBaseTypeEnum.Ole Then
+                    If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                         dt = OpenDataTable(mSql, "", False)
                         If bIsFiltered = True Then
                             DropTableExist(TRNDATESTR, False)
@@ -388,7 +388,7 @@ Partial Public Class ClsReport2
                     End Select
 
                     If bIsFiltered = True Then
-                        If DBType = EnumClass.DataBaseTypeEnum.Ole Then
+                        If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                             ExecuteQuery(mSql, False, 180)
                         Else
                             ExecuteQuery(mSql, True, 180)
@@ -434,7 +434,7 @@ Partial Public Class ClsReport2
         Finally
             ' This block runs on every exit, including the early ones. Ole connections are closed
             ' here. Other database types drop the temp table explicitly.
-            If DBType = EnumClass.DataBaseTypeEnum.Ole Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 Call cnClose()
             Else
                 DropTableExist(TRNDATESTR, True)

@@ -58,7 +58,7 @@ Partial Public Class ClsReport2
                 If Month(Stdate) = Month(EnDate) And Year(EnDate) = Year(Stdate) Then
                     Table = GetTrnMonthTableName(EnDate, True)
                 End If
-                If DBType = DataBaseTypeEnum.OraDb Then
+                If DBType = DataBaseTypeEnum.ORACLE Then
                     ' Time, a random part and the terminal id are combined to lower the chance
                     ' that two sessions pick the same table name. "hh" is the 12-hour clock.
                     TempTab = "TemTransDurWise" & Now.ToString("hhmmss") & Int(Rnd() * 1000) & terminalid
@@ -291,7 +291,7 @@ Partial Public Class ClsReport2
                     End If
                 End If
 
-                If DBType = DataBaseTypeEnum.OraDb Then
+                If DBType = DataBaseTypeEnum.ORACLE Then
                     ExecuteQuery(mSQl, True, 180)
                 Else
                     ExecuteQuery(mSQl, False, 180)

@@ -28,7 +28,7 @@ Partial Public Class ClsReport2
             Select Case DBType
                 Case EnumClass.DataBaseTypeEnum.Oracle
                     strSQL &= " ltrim(c.Descr) AS Reason "
-                Case EnumClass.DataBaseTypeEnum.MSSQL
+                Case EnumClass.DataBaseTypeEnum.SQLSERVER
                     strSQL &= " c.Descr AS Reason "
             End Select
             strSQL &= " FROM TrnSuspiciousDetails a LEFT OUTER JOIN Users b ON a.MarkOpr=b.Code "
@@ -40,7 +40,7 @@ Partial Public Class ClsReport2
                 strSQL &= " AND a.TrnDate BETWEEN '" & GetDateStringForSQL(CDate(FromTrnDate), False) & "' AND '" & GetDateStringForSQL(CDate(ToTrnDate), False) & "'"
             End If
             If IsDateNull(FromMarkDate) = False AndAlso IsDateNull(ToMarkDate) = False Then
-                If DBType = EnumClass.DataBaseTypeEnum.MSSQL Then
+                If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     ' The first 12 characters of the default datetime text hold only the date, so
                     ' the time of day is cut off. Marks made late on the end date therefore still
                     ' fall inside BETWEEN.
@@ -76,7 +76,7 @@ Partial Public Class ClsReport2
             Select Case DBType
                 Case EnumClass.DataBaseTypeEnum.Oracle
                     strSQL &= " ORDER BY AcNo"
-                Case EnumClass.DataBaseTypeEnum.MSSQL
+                Case EnumClass.DataBaseTypeEnum.SQLSERVER
                     strSQL &= " ORDER BY a.AcNo"
             End Select
             dt = OpenDataTable(strSQL, "", True)

@@ -134,7 +134,7 @@ Partial Public Class ClsReport2
                 ' identically in both tables.
                 strSQL.Append(" Union " & strSQL.ToString.Replace(tb, "DailyTransactions"))
             End If
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.POSTGRESQL Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
                 strSQL.Append(" order by  trndate,tdbatchnumber,TransactionCode,crdr desc,auto ")
             Else
                 strSQL.Append(" order by  a.trndate,a.tdbatchnumber,a.TransactionCode,a.crdr desc,a.auto ")

@@ -145,7 +145,7 @@ Partial Public Class ClsReport2
                             strSql = strSql & _
                                 " (select cbk.name from clearingbanks cbk,branchmaster br where cbk.CityCode=br.CityCode and cbk.code=a.bankcode and br.Code = a.BranchCode ) as bkname, " & _
                                 " (select cbr.name from clearingbranches cbr,branchmaster br where  cbr.CityCode=br.CityCode and cbr.code=a.clgbranch and cbr.bankcode=a.bankcode and br.Code = a.BranchCode  ) as brname "
-                        Case EnumClass.DataBaseTypeEnum.MSSQL
+                        Case EnumClass.DataBaseTypeEnum.SQLSERVER
                             strSql = strSql & _
                                 " (select top 1 cbk.name from clearingbanks cbk,branchmaster br where cbk.CityCode=br.CityCode and cbk.code=a.bankcode and br.Code = a.BranchCode ) as bkname, " & _
                                 " (select top 1 cbr.name from clearingbranches cbr,branchmaster br where  cbr.CityCode=br.CityCode and cbr.code=a.clgbranch and cbr.bankcode=a.bankcode and br.Code = a.BranchCode  ) as brname "
@@ -190,7 +190,7 @@ Partial Public Class ClsReport2
                             strSql = strSql & _
                                 " (select cbk.name from clearingbanks cbk,branchmaster br where  cbk.CityCode=br.CityCode and cbk.code=a.bankcode and br.Code = a.BranchCode ) as bkname, " & _
                                 " (select cbr.name from clearingbranches cbr,branchmaster br where  cbr.CityCode=br.CityCode and cbr.code=a.clgbranch and cbr.bankcode=a.bankcode and br.Code = a.BranchCode ) as brname "
-                        Case EnumClass.DataBaseTypeEnum.MSSQL
+                        Case EnumClass.DataBaseTypeEnum.SQLSERVER
                             strSql = strSql & _
                                " (select  top 1 cbk.name from clearingbanks cbk,branchmaster br where  cbk.CityCode=br.CityCode and cbk.code=a.bankcode and br.Code = a.BranchCode ) as bkname, " & _
                                " (select  top 1 cbr.name from clearingbranches cbr,branchmaster br where  cbr.CityCode=br.CityCode and cbr.code=a.clgbranch and cbr.bankcode=a.bankcode and br.Code = a.BranchCode ) as brname "

@@ -251,7 +251,7 @@ Partial Public Class ClsReport2
                     ' 0-999 number and the terminal id, so runs at the same moment from different
                     ' terminals get different names. For example, 02:15:30, random 427 and
                     ' terminal 12 give BondDepositPreMatu02153042712.
-                    If DBType = EnumClass.DataBaseTypeEnum.DbTypeOracle Then
+                    If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                         mTmpTable = "BondDepositPreMatu" & Now.ToString("hhmmss") & Int(Rnd() * 1000) & terminalid
                         ' On Oracle this is a real table, so any table left over with the same
                         ' name is dropped before it is created.
@@ -261,7 +261,7 @@ Partial Public Class ClsReport2
                         mTmpTable = "#BondDepositPreMatu" & Now.ToString("hhmmss") & Int(Rnd() * 1000) & terminalid
                     End If
 
-                    If DBType = EnumClass.DataBaseTypeEnum.DbTypeOracle Then
+                    If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                         ' mBranch is not prefixed with a table alias, because MonthlyTransactions
                         ' is the only table in this statement. Types 21 and 26 are kept out of the
                         ' payment transactions.
@@ -285,7 +285,7 @@ Partial Public Class ClsReport2
                         End If
                     End If
 
-                    If DBType = EnumClass.DataBaseTypeEnum.DbTypeOracle Then
+                    If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                         ExecuteQuery(strQuery, True, 180)
                     Else
                         ExecuteQuery(strQuery, False, 180)

@@ -333,7 +333,7 @@ Partial Public Class ClsReport2
             ' The Oracle work table is a permanent table, so it is dropped here. SQL Server work
             ' tables carry the # prefix and are not dropped here.
             Select Case DBType
-                Case DataBaseTypeEnum.VB6SqlServer
+                Case DataBaseTypeEnum.SQLSERVER
                     cnClose()
                 Case DataBaseTypeEnum.Oracle
                     DropTableExist(gTmpTable, True)

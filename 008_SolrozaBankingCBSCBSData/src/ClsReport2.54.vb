@@ -34,7 +34,7 @@ Partial Public Class ClsReport2
                 If Val(ArrRow(I)) <> 0 Then
                     Select Case I
                         Case 0
-                            If DBType = EnumClass.DataBaseTypeEnum.clsORACLEDB Then
+                            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                                 ' The working date is written with an explicit format and
                                 ' usCulture so the SQL date literal does not follow the thread's
                                 ' culture. A 3-month boundary becomes 90 days here.
@@ -48,7 +48,7 @@ Partial Public Class ClsReport2
                             End If
                             RowHead(I) = "Upto  " & ArrRow(I) & IIf(ArrPeriod(I) = 0, " Days ", " Months ")
                         Case 1 To 10
-                            If DBType = EnumClass.DataBaseTypeEnum.clsORACLEDB Then
+                            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                                 RowCondition(I) = "(to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False), usCulture) & "') - MaturityDate) > " _
                                                   & IIf(ArrPeriod(I - 1) = 0, Val(ArrRow(I - 1)), Val(ArrRow(I - 1)) * 30)
                             Else
@@ -59,7 +59,7 @@ Partial Public Class ClsReport2
                             ' previous 30 days gives "31 Days  To  90 Days ".
                             RowHead(I) = ArrRow(I - 1) + 1 & IIf(ArrPeriod(I - 1) = 0, " Days ", " Months ")
                             If Val(ArrRow(I)) <> 0 Then
-                                If DBType = EnumClass.DataBaseTypeEnum.clsORACLEDB Then
+                                If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                                     RowCondition(I) = RowCondition(I) & " and (to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False), usCulture) & "') - MaturityDate) <= " _
                                                       & IIf(ArrPeriod(I) = 0, Val(ArrRow(I)), Val(ArrRow(I)) * 30)
                                 Else
@@ -72,7 +72,7 @@ Partial Public Class ClsReport2
                             ' following slot becomes the open-ended row starting from this
                             ' boundary.
                             If Val(ArrRow(I + 1)) = 0 Then
-                                If DBType = EnumClass.DataBaseTypeEnum.clsORACLEDB Then
+                                If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                                     RowCondition(I + 1) = "(to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False), usCulture) & "') - MaturityDate) >= " _
                                                       & IIf(ArrPeriod(I) = 0, Val(ArrRow(I)), Val(ArrRow(I)) * 30)
                                 Else
@@ -87,7 +87,7 @@ Partial Public Class ClsReport2
                             End If
                         ' The last boundary always also opens row 12 as "More than".
                         Case 11
-                            If DBType = EnumClass.DataBaseTypeEnum.clsORACLEDB Then
+                            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                                 RowCondition(I) = "(to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False), usCulture) & "') - MaturityDate) > " _
                                                   & IIf(ArrPeriod(I - 1) = 0, Val(ArrRow(I - 1)), Val(ArrRow(I - 1)) * 30) & " and (to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False), usCulture) & "') - MaturityDate) >= " _
                                                   & IIf(ArrPeriod(I) = 0, Val(ArrRow(I)), Val(ArrRow(I)) * 30)
@@ -97,7 +97,7 @@ Partial Public Class ClsReport2
                                                   & IIf(ArrPeriod(I) = 0, Val(ArrRow(I)), Val(ArrRow(I)) * 30)
                             End If
                             RowHead(I) = ArrRow(I - 1) & IIf(ArrPeriod(I - 1) = 0, " Days ", " Months ") & " To " & ArrRow(I) & IIf(ArrPeriod(I) = 0, " Days ", " Months ")
-                            If DBType = EnumClass.DataBaseTypeEnum.clsORACLEDB Then
+                            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                                 RowCondition(I + 1) = "(to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False), usCulture) & "') - MaturityDate) >= " _
                                                   & IIf(ArrPeriod(I) = 0, Val(ArrRow(I)), Val(ArrRow(I)) * 30)
                             Else

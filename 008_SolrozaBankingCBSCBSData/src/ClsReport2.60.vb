@@ -42,7 +42,7 @@ Partial Public Class ClsReport2
             If Type = 1 Then
                 ' Oracle has no TOP, so both sides are cut to one row by wrapping the query and
                 ' keeping rownum < 2.
-                If DBType = EnumClass.DataBaseTypeEnum.OraClient Then
+                If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
 
                     sql.Append(" select * from ( ")
                     sql.Append(" select * from ( ")
@@ -128,7 +128,7 @@ Partial Public Class ClsReport2
                 ' In a reversal the sides swap. The AcNo leg is reported under the Debit columns
                 ' and a counter leg under the Credit columns, with that leg's own amount and not a
                 ' sum.
-                If DBType = EnumClass.DataBaseTypeEnum.OraClient Then
+                If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
 
                     sql.Append(" select * from ( ")
                     sql.Append(" select * from ( ")

@@ -37,7 +37,7 @@ Partial Public Class ClsReport2
                     mCriteria = " And L.TrnDate = '" & Me.GetDateStringForSQL(iTrnDate, False) & "'"
                 End If
 
-                If Me.getBankNature = BankingNatureEnum.Rural_Bank Then
+                If Me.getBankNature = BankNatureEnum.Rural_Bank Then
                     ' For rural banks the instalment amount comes from the repayment schedule
                     ' row dated at nextinstdate, not from the loan row.
                     sbSQL.Append(" Select a.acno,a.name,l.numberofinst,l.dueinstalment,l.paidinstalment,nextinstdate as  nextinstdate ,(select amount from loanrepaymentsschedule s1 where s1.acno=l.acno and s1.instalmentdate=l.nextinstdate) instalmentamount,inpa.classification," & mGenField & "(c.cellphone,resphone1) contactno  ")
@@ -85,7 +85,7 @@ Partial Public Class ClsReport2
                 ' Only rural banks get a WHERE clause, which keeps accounts with a nonzero
                 ' clear balance or accumulated interest. Other banks list every matching
                 ' account.
-                If Me.getBankNature = BankingNatureEnum.Rural_Bank Then
+                If Me.getBankNature = BankNatureEnum.Rural_Bank Then
                     sbSQL.Append(" where (" & GetIsNullForSQL() & "(am.clearbalance,0) <> 0 or " & GetIsNullForSQL() & "(am.accumulatedint,0)<> 0 )")
                 End If
                 mDataTable = OpenDataTable(sbSQL.ToString, "", True)

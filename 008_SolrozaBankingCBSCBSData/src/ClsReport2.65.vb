@@ -127,13 +127,13 @@ Partial Public Class ClsReport2 : Inherits clsCommon
             If rptObj.GetReport(ReportId.ODInterestWiseAnalysis, RptFileTypeEnum.CrystalRptFile, True) Then
 
                 Select Case DBType
-                    Case DataBaseTypeEnum.ORA
+                    Case DataBaseTypeEnum.ORACLE
                         ' Opening balance order: the closing balance on the working date, else the
                         ' opening balance of a later balance row, else the account's own opening
                         ' balance, else 0. Keep the Oracle and SQL Server forms equivalent; only
                         ' these two database types are handled.
                         mIsNullOpenBal = "nvl((select closingbalance from balances b where b.branchcode=a.branchcode and b.acno=a.acno and b.trndate='" & GetDateStringForSQL(mworkingdate, False) & "' and rownum < 2),nvl((select openingbalance from balances b where b.branchcode=a.branchcode and b.trndate>'" & GetDateStringForSQL(mworkingdate, False) & "'  and b.acno = a.acno and rownum < 2 order by b.trndate),nvl(a.openingbalance,0))) as openingbalance "
-                    Case DataBaseTypeEnum.SQL
+                    Case DataBaseTypeEnum.SQLSERVER
                         mIsNullOpenBal = "isnull((select top 1 closingbalance from balances b where b.branchcode=a.branchcode and b.acno=a.acno and b.trndate='" & GetDateStringForSQL(mworkingdate, False) & "' ),isnull((select top 1 openingbalance from balances b where b.branchcode=a.branchcode and b.trndate>'" & GetDateStringForSQL(mworkingdate, False) & "'  and b.acno = a.acno order by b.trndate),isnull(a.openingbalance,0))) as openingbalance "
                 End Select
 

@@ -187,7 +187,7 @@ Partial Public Class ClsReport2
                        & " where UPPER(at.CurrencyCode) = UPPER(a.CurrencyCode) and  at.code=a.actype and " _
                        & " a.customernumber = c.code and a.branchcode=c.branchcode " _
                        & " and a.acno = " & dblStartAcNo
-            ElseIf DBType = DataBaseTypeEnum.OracleClient Then
+            ElseIf DBType = DataBaseTypeEnum.ORACLE Then
                 mStrSQL = "select c.code,c.name,c.resaddress1,c.resaddress2,c.resaddress3,c.rescity,c.respin, c.resphone1,c.resphone2,c.EmailID,at.AccountName as alphacode ,nvl(am.ClearBalance,0) + nvl(am.PendingClg,0) + nvl(am.AccumulatedInt,0) Balance  " _
                & " from accounts a, customer c,accounttype at,AccountMaster am" _
                & " where UPPER(at.CurrencyCode) = UPPER(a.CurrencyCode) and  at.code=a.actype and " _
@@ -481,7 +481,7 @@ Partial Public Class ClsReport2
                 Dim strPhoneEmail As String = ""
                 Try
 
-                    If DBType = DataBaseTypeEnum.OracleClient Then
+                    If DBType = DataBaseTypeEnum.ORACLE Then
                         ' The branch text is one string in three parts separated by "^&*": name
                         ' and address, phone, and email. The Oracle form omits the pin code. The
                         ' other form adds " PinCode-n" only when the pin is non-zero.

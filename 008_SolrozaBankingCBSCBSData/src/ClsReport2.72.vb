@@ -89,7 +89,7 @@ Partial Public Class ClsReport2
                 bullionCount = CShort(bullionCat.Rows.Count)
                 Dim stat As New dStatistics
                 ' Security structure codes are looked up by code for field 4 of base code 2.
-                dtSecurities = stat.GetList(myListOptions.AsPerCode, spStatictics.SecStructCodes, "")
+                dtSecurities = stat.GetList(myListOptions.AsPerCode, Enums.iEnumClass.spStatictics.SecStructCodes, "")
                 securityTypeCount = CShort(dtSecurities.Rows.Count)
 
                 ' These columns form the table handed to the report at SetDataSource. valuen is

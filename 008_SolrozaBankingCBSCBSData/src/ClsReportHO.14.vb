@@ -1,5 +1,5 @@
 Imports Solroza.Banking.CFBS.Functions
-Imports Solroza.Banking.CBS.iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 
 Partial Public Class ClsReportHO
     Inherits clsCommon

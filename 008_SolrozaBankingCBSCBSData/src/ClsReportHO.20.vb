@@ -228,7 +228,7 @@ Partial Public Class ClsReportHO
                                 " and a.acno between " & pStAcNo & " and " & pEndAcNo & _
                                 " "
                 End If
-                If DBType = DataBaseTypeEnum.Oracle8i Then
+                If DBType = DataBaseTypeEnum.ORACLE Then
                     strSQL = strSQL & " Order By TrnDate "
                 Else
                     strSQL = strSQL & " Order By d.TrnDate "
@@ -274,7 +274,7 @@ Partial Public Class ClsReportHO
                                 "   Group by a.CurrencyCode, a.acno, a.name "
                 End If
 
-                If DBType = DataBaseTypeEnum.Oracle8i Then
+                If DBType = DataBaseTypeEnum.ORACLE Then
                     strSQL = strSQL & " Order By Acno "
                 Else
                     strSQL = strSQL & " Order By a.Acno "

@@ -4,7 +4,7 @@ Imports System.math
 Imports System.Configuration
 
 
-Imports iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports Solroza.Banking.CBS.Enums
 Imports Solroza.Banking.CBS.Functions
 
@@ -68,7 +68,7 @@ Partial Public Class ClsReportHO
             ' tmpTDBatch03152207512. The Finally block drops it.
             tmpTDBatchTable = "tmpTDBatch" & Now.ToString("hhmmssff") & Int(Rnd() * 1000)
 
-            If DBType = Enums.DataBaseTypeEnum.Oracle Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                 ' Distinct (batch, date, side) for cash legs only, codes 1 and 4, over the whole
                 ' month table. Transfer legs are later reclassified as cash when their batch has a
                 ' cash leg on the same date.
@@ -106,7 +106,7 @@ Partial Public Class ClsReportHO
                 ' date. Withdrawals follow the same rule with 6 and 4.
                 TrnTypeSql = " and ( t.crdr=1 or (t.crdr=3 and t.tdbatchnumber in (select t1.TDBatchNumber from " & tmpTDBatchTable & " t1 where t.TDBatchNumber=t1.TDBatchNumber and t.trndate=t1.trndate and t1.CrDr = 1 )))   "
                 PDrSql = " and ( t.crdr=4 or (t.crdr=6 and t.tdbatchnumber in (select t1.TDBatchNumber from " & tmpTDBatchTable & " t1 where t.TDBatchNumber=t1.TDBatchNumber and t.trndate=t1.trndate and t1.CrDr = 4 )))   "
-                If DBType = Enums.DataBaseTypeEnum.Oracle Then
+                If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                     ' The cast gives the Particulars column a declared type and width on Oracle
                     ' instead of one taken from the literal.
                     DrSql = "cast('Cash Deposits' as nvarchar2(2000)) as Particulars"
@@ -121,7 +121,7 @@ Partial Public Class ClsReportHO
                 PCrSql = "5 as CrDr"
                 TrnTypeSql = " and t.crdr = 2 "
                 PDrSql = " and t.crdr = 5 "
-                If DBType = Enums.DataBaseTypeEnum.Oracle Then
+                If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                     DrSql = "cast('Clearing Deposits' as nvarchar2(2000)) as Particulars"
                     CrSql = "cast('Clearing Withdrawals' as nvarchar2(2000)) as Particulars"
                 Else
@@ -137,7 +137,7 @@ Partial Public Class ClsReportHO
                 TrnTypeSql = " and  t.crdr = 3 and t.tdbatchnumber not in (select t1.TDBatchNumber from " & tmpTDBatchTable & " t1 where t.TDBatchNumber=t1.TDBatchNumber and t.trndate=t1.trndate and t1.CrDr in (1,4) )"
                 PDrSql = " and  t.crdr = 6 and t.tdbatchnumber not in (select t1.TDBatchNumber from " & tmpTDBatchTable & " t1 where t.TDBatchNumber=t1.TDBatchNumber and t.trndate=t1.trndate and t1.CrDr in (1,4) )"
 
-                If DBType = Enums.DataBaseTypeEnum.Oracle Then
+                If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                     DrSql = "cast('Transfer Deposits' as nvarchar2(2000)) as Particulars"
                     CrSql = "cast('Transfer Withdrawals' as nvarchar2(2000)) as Particulars"
                 Else
@@ -170,7 +170,7 @@ Partial Public Class ClsReportHO
                 PDrSql = " and  t.crdr > 3 "
 
                 If rdbBelow = True Then
-                    If DBType = Enums.DataBaseTypeEnum.Oracle Then
+                    If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                         DrSql = "cast('All Deposits' as nvarchar2(2000)) as Particulars"
                         CrSql = "cast('All Withdrawals' as nvarchar2(2000)) as Particulars"
                     Else
@@ -178,7 +178,7 @@ Partial Public Class ClsReportHO
                         CrSql = "'All Withdrawals' as Particulars"
                     End If
                 Else
-                    If DBType = Enums.DataBaseTypeEnum.Oracle Then
+                    If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                         DrSql = "case " & _
                                 "when t.crdr=1 then cast('Cash Deposits' as nvarchar2(2000)) " & _
                                 " when t.crdr=2 then cast('Clearing Deposits' as nvarchar2(2000)) " & _
@@ -215,7 +215,7 @@ Partial Public Class ClsReportHO
             End If
 
             Randomize()
-            If DBType = Enums.DataBaseTypeEnum.Oracle Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                 pTrnTable = "tmptrans" & Now.ToString("hhmmssff") & Int(Rnd() * 1000)
                 CreateTableSql = " Create Table " & pTrnTable & " AS "
                 ' On Oracle, CREATE TABLE AS fails if the name exists, so any leftover table is
@@ -262,7 +262,7 @@ Partial Public Class ClsReportHO
             End If
             ExecuteQuery(trnsql, True, 180)
 
-            If DBType = Enums.DataBaseTypeEnum.Oracle Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                 ' These columns are added after creation because the select does not produce them.
                 ' AFNamt and isUsed are not filled here.
                 ExecuteQuery("alter table " & pTrnTable & " add AFNamt Numeric(19,4) ", True, 180)

@@ -15,7 +15,7 @@ Partial Public Class ClsReportHO
     ''' Builds a master-code listing in the current thread culture's language and returns the bound
     ''' report; BlnData is False and Nothing is returned when the query yields no rows.
     ''' </summary>
-    Function Get2FldMstList(ByRef BlnData As Boolean, ByVal StateCode As EnumClass.spStatictics, ByVal RptTitle As String, ByVal userid As String, ByVal terminalid As Integer, ByVal mBranchCode As String, ByVal workingdate As Date) As CrystalDecisions.CrystalReports.Engine.ReportDocument
+    Function Get2FldMstList(ByRef BlnData As Boolean, ByVal StateCode As iEnumClass.spStatictics, ByVal RptTitle As String, ByVal userid As String, ByVal terminalid As Integer, ByVal mBranchCode As String, ByVal workingdate As Date) As CrystalDecisions.CrystalReports.Engine.ReportDocument
         Dim StrSql As String = ""
         Dim StrTableName As String = ""
         Dim objReport As New clsCallReport()
@@ -58,13 +58,13 @@ Partial Public Class ClsReportHO
             ' the quoted culture literal rather than a source column.
             Select Case DBType
                 Case EnumClass.DataBaseTypeEnum.SqlServer
-                    If StateCode = EnumClass.spStatictics.TransactionCode Then
+                    If StateCode = iEnumClass.spStatictics.TransactionCode Then
                         mstr = "code,descr , '1' as grpcode , '1' as grpname ," & CollLangid & " as  langid into " + StrTableName
                     Else
                         mstr = "code,descr , '1' as grpcode , '1' as grpname ,langid into " + StrTableName
                     End If
                 Case EnumClass.DataBaseTypeEnum.Oracle
-                    If StateCode = EnumClass.spStatictics.TransactionCode Then
+                    If StateCode = iEnumClass.spStatictics.TransactionCode Then
                         mstr = "code,descr , '1' as grpcode , '1' as grpname ," & CollLangid & " as  langid "
                     Else
                         mstr = "code,descr , '1' as grpcode , '1' as grpname ,langid "
@@ -74,12 +74,12 @@ Partial Public Class ClsReportHO
             ' columnName is the source column copied into descr by the update further down; it
             ' stays "descr" unless overridden below.
             columnName = "descr"
-            If StateCode = EnumClass.spStatictics.AccountCodes Then
+            If StateCode = iEnumClass.spStatictics.AccountCodes Then
                 mstr = "code,accountname as descr , '1' as grpcode , '1' as grpname "
                 columnName = "accountname"
             End If
 
-            If StateCode = EnumClass.spStatictics.MaintainHead Then
+            If StateCode = iEnumClass.spStatictics.MaintainHead Then
                 Select Case DBType
                     Case EnumClass.DataBaseTypeEnum.SqlServer
                         mstr = "code,description as descr , '1' as grpcode , '1' as grpname into " + StrTableName
@@ -89,7 +89,7 @@ Partial Public Class ClsReportHO
                 columnName = "description"
             End If
 
-            If StateCode = EnumClass.spStatictics.Occupation Then
+            If StateCode = iEnumClass.spStatictics.Occupation Then
                 Select Case DBType
                     Case EnumClass.DataBaseTypeEnum.SqlServer
                         mstr = "code,name as descr , '1' as grpcode , '1' as grpname into " + StrTableName
@@ -105,22 +105,22 @@ Partial Public Class ClsReportHO
                 StrSql = " Create table " + StrTableName + "  as  Select " & mstr & " From " & objDBObject(StateCode)
             End If
 
-            If StateCode = EnumClass.spStatictics.AccountCodes Then
+            If StateCode = iEnumClass.spStatictics.AccountCodes Then
                 ' " and Basetype<>1" is appended directly after the From source, so that source
                 ' text must already end in a where clause.
                 StrSql = StrSql & " and Basetype<>1 "
                 StrSql = StrSql & " Order By Code "
-            ElseIf StateCode = EnumClass.spStatictics.Occupation Or StateCode = EnumClass.spStatictics.Country Or StateCode = EnumClass.spStatictics.StateCode Or StateCode = EnumClass.spStatictics.PriorityBranch Or StateCode = EnumClass.spStatictics.State Or StateCode = EnumClass.spStatictics.Relation Or StateCode = EnumClass.spStatictics.Constitution Or StateCode = EnumClass.spStatictics.CLOFFCODE Then
+            ElseIf StateCode = iEnumClass.spStatictics.Occupation Or StateCode = iEnumClass.spStatictics.Country Or StateCode = iEnumClass.spStatictics.StateCode Or StateCode = iEnumClass.spStatictics.PriorityBranch Or StateCode = iEnumClass.spStatictics.State Or StateCode = iEnumClass.spStatictics.Relation Or StateCode = iEnumClass.spStatictics.Constitution Or StateCode = iEnumClass.spStatictics.CLOFFCODE Then
 
-            ElseIf StateCode = EnumClass.spStatictics.CasteMaster Then
+            ElseIf StateCode = iEnumClass.spStatictics.Caste Then
                 ' These queries replace StrSql entirely and do not use the temporary table; only
                 ' the group side is filtered by language.
                 StrSql = "select c.code , c.descr , r.code as GrpCode , r.descr as grpname from religion r , caste c where c.religioncode = r.code and upper(r.langid) = " + CollLangid + " order by r.code"
-            ElseIf StateCode = EnumClass.spStatictics.InsuranceCompanyMaster Then
+            ElseIf StateCode = iEnumClass.spStatictics.InsuranceCompanyMst Then
                 StrSql = "select c.code , c.Name as descr , r.code as GrpCode , r.descr as grpname from InsuranceCompanyMaster r , InsuranceType c where c.CompCode = r.code and upper(r.langid) = " + CollLangid + " order by r.code"
-            ElseIf StateCode = EnumClass.spStatictics.DirMast Then
+            ElseIf StateCode = iEnumClass.spStatictics.DirMast Then
                 StrSql = "select code, Name As descr, PositionInCompany as descr from DirectorMaster Where upper(langid) = " + CollLangid + " order by code"
-            ElseIf StateCode = EnumClass.spStatictics.SecClass Then
+            ElseIf StateCode = iEnumClass.spStatictics.SecClass Then
                 If DBType = EnumClass.DataBaseTypeEnum.SqlServer Then
                     ' SecClass, opMode and Locations follow two steps: copy rows into the
                     ' temporary table, then overwrite descr with the user-language description for
@@ -152,7 +152,7 @@ Partial Public Class ClsReportHO
                     ExecuteQuery(StrSql, False, 180)
                 End If
                 StrSql = "select * from " & StrTableName
-            ElseIf StateCode = EnumClass.spStatictics.opMode Then
+            ElseIf StateCode = iEnumClass.spStatictics.OperationMode Then
 
                 If DBType = EnumClass.DataBaseTypeEnum.SqlServer Then
                     ' opMode copies the EN-US rows first; the update below then replaces descr
@@ -182,7 +182,7 @@ Partial Public Class ClsReportHO
                     ExecuteQuery(StrSql, False, 180)
                 End If
                 StrSql = "select * from " & StrTableName
-            ElseIf StateCode = EnumClass.spStatictics.Locations Then
+            ElseIf StateCode = iEnumClass.spStatictics.Location Then
                 If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                     StrSql = "Create table " + StrTableName + " as Select alphacode as code , descr  , '1' as grpcode , '1' as grpname ,langid  from ExternalLocation where upper(langid) = " + CollLangid + "  order by alphacode "
                 Else
@@ -217,7 +217,7 @@ Partial Public Class ClsReportHO
                 ' TransactionCode is not filtered by language since its langid is already the
                 ' literal; every other code copies the EN-US rows and relies on the update below
                 ' to swap in the user's language.
-                If StateCode = EnumClass.spStatictics.TransactionCode Then
+                If StateCode = iEnumClass.spStatictics.TransactionCode Then
                     StrSql += " Where 1 = 1 "
                 Else
                     StrSql += " where upper(langid) = 'EN-US' "
@@ -231,13 +231,13 @@ Partial Public Class ClsReportHO
 
 
                 If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
-                    If StateCode = EnumClass.spStatictics.TransactionCode Then
+                    If StateCode = iEnumClass.spStatictics.TransactionCode Then
                         StrSql = "update " & StrTableName & " a set a.descr = (select d." & columnName & " from " & objDBObject(StateCode) & " d , " & StrTableName & " s where s.code = d.code ) where a.code in (select d.code from " & objDBObject(StateCode) & " d , " & StrTableName & " s where s.code = d.code )"
                     Else
                         StrSql = "update " & StrTableName & " a set a.descr = (select d." & columnName & " from " & objDBObject(StateCode) & " d , " & StrTableName & " s where s.code = d.code and d.langid = " + CollLangid + ") where a.code in (select d.code from " & objDBObject(StateCode) & " d , " & StrTableName & " s where s.code = d.code and d.langid = " + CollLangid + ")"
                     End If
                 Else
-                    If StateCode = EnumClass.spStatictics.TransactionCode Then
+                    If StateCode = iEnumClass.spStatictics.TransactionCode Then
                         StrSql = "update " & StrTableName & " set descr = d." & columnName & " from " & objDBObject(StateCode) & " d , " & StrTableName & " s where s.code = d.code "
                     Else
                         StrSql = "update " & StrTableName & " set descr = d." & columnName & " from " & objDBObject(StateCode) & " d , " & StrTableName & " s where s.code = d.code and d.langid = " + CollLangid + ""
@@ -265,9 +265,9 @@ Partial Public Class ClsReportHO
 
             ' Template 1002 serves opMode and 1003 serves SecClass, matching their extra columns;
             ' every other code uses 1001 with the five-column layout.
-            If StateCode = EnumClass.spStatictics.opMode Then
+            If StateCode = iEnumClass.spStatictics.OperationMode Then
                 ret = objReport.GetReport(1002, EnumClass.RptFileTypeEnum.RPT, True)
-            ElseIf StateCode = EnumClass.spStatictics.SecClass Then
+            ElseIf StateCode = iEnumClass.spStatictics.SecClass Then
                 ret = objReport.GetReport(1003, EnumClass.RptFileTypeEnum.RPT, True)
             Else
                 ret = objReport.GetReport(1001, EnumClass.RptFileTypeEnum.RPT, True)
@@ -281,9 +281,9 @@ Partial Public Class ClsReportHO
                     ' Only CasteMaster rows carry real groups; elsewhere grpcode is the constant
                     ' '1', so the header is suppressed. The opMode and SecClass templates are left
                     ' as designed.
-                    If StateCode = EnumClass.spStatictics.CasteMaster Then
+                    If StateCode = iEnumClass.spStatictics.Caste Then
                         objReport.m_Report.ReportDefinition.Sections(DirectCast(objReport.m_Report.ReportDefinition.Areas("GroupHeaderArea1"), CrystalDecisions.CrystalReports.Engine.Area).Sections(0).Name).SectionFormat.EnableSuppress = False
-                    ElseIf StateCode = EnumClass.spStatictics.opMode Or StateCode = EnumClass.spStatictics.SecClass Then
+                    ElseIf StateCode = iEnumClass.spStatictics.OperationMode Or StateCode = iEnumClass.spStatictics.SecClass Then
                     Else
                         objReport.m_Report.ReportDefinition.Sections(DirectCast(objReport.m_Report.ReportDefinition.Areas("GroupHeaderArea1"), CrystalDecisions.CrystalReports.Engine.Area).Sections(0).Name).SectionFormat.EnableSuppress = True
                     End If

@@ -63,23 +63,23 @@ Partial Public Class ClsReportHO
                     Call StringToRs(mTblRS, "")
                     Call StringToRs(mTblRS, sWork)
                     Call StringToRs(mTblRS, Replace(GetSpace(FindLen(sWork)), " ", "."))
-                    mStr = Left(gStatisticsDescr(spStatictics.spPurposeCode, Val(.Rows(i).Item("Purpose1From") & "")), 50)
+                    mStr = Left(gStatisticsDescr(iEnumClass.spStatictics.Purpose, Val(.Rows(i).Item("Purpose1From") & "")), 50)
                     sWork = mStr + GetSpace(60 - FindLen(mStr))
-                    mStr = Left(gStatisticsDescr(spStatictics.spPurposeCode, Val(.Rows(i).Item("Purpose1To") & "")), 50)
+                    mStr = Left(gStatisticsDescr(iEnumClass.spStatictics.Purpose, Val(.Rows(i).Item("Purpose1To") & "")), 50)
                     sWork = sWork & mStr
                     If Trim(sWork) <> "" Then
                         Call StringToRs(mTblRS, sWork)
                     End If
-                    mStr = Left(gStatisticsDescr(spStatictics.spPurposeCode, Val(.Rows(i).Item("Purpose2From") & "")), 50)
+                    mStr = Left(gStatisticsDescr(iEnumClass.spStatictics.Purpose, Val(.Rows(i).Item("Purpose2From") & "")), 50)
                     sWork = mStr + GetSpace(60 - FindLen(mStr))
-                    mStr = Left(gStatisticsDescr(spStatictics.spPurposeCode, Val(.Rows(i).Item("Purpose2To") & "")), 50)
+                    mStr = Left(gStatisticsDescr(iEnumClass.spStatictics.Purpose, Val(.Rows(i).Item("Purpose2To") & "")), 50)
                     sWork = sWork & mStr
                     If Trim(sWork) <> "" Then
                         Call StringToRs(mTblRS, sWork)
                     End If
-                    mStr = Left(gStatisticsDescr(spStatictics.spPurposeCode, Val(.Rows(i).Item("Purpose3From") & "")), 50)
+                    mStr = Left(gStatisticsDescr(iEnumClass.spStatictics.Purpose, Val(.Rows(i).Item("Purpose3From") & "")), 50)
                     sWork = mStr + GetSpace(60 - FindLen(mStr))
-                    mStr = Left(gStatisticsDescr(spStatictics.spPurposeCode, Val(.Rows(i).Item("Purpose3To") & "")), 50)
+                    mStr = Left(gStatisticsDescr(iEnumClass.spStatictics.Purpose, Val(.Rows(i).Item("Purpose3To") & "")), 50)
                     sWork = sWork & mStr
                     If Trim(sWork) <> "" Then
                         Call StringToRs(mTblRS, sWork)
@@ -89,23 +89,23 @@ Partial Public Class ClsReportHO
                     Call StringToRs(mTblRS, "")
                     Call StringToRs(mTblRS, sWork)
                     Call StringToRs(mTblRS, Replace(GetSpace(FindLen(sWork)), " ", "."))
-                    mStr = Left(gStatisticsDescr(spStatictics.spIndustryCode, Val(.Rows(i).Item("Industry1From") & "")), 50)
+                    mStr = Left(gStatisticsDescr(iEnumClass.spStatictics.Industry, Val(.Rows(i).Item("Industry1From") & "")), 50)
                     sWork = mStr + GetSpace(60 - FindLen(mStr))
-                    mStr = Left(gStatisticsDescr(spStatictics.spIndustryCode, Val(.Rows(i).Item("Industry1To") & "")), 50)
+                    mStr = Left(gStatisticsDescr(iEnumClass.spStatictics.Industry, Val(.Rows(i).Item("Industry1To") & "")), 50)
                     sWork = sWork & mStr
                     If Trim(sWork) <> "" Then
                         Call StringToRs(mTblRS, sWork)
                     End If
-                    mStr = Left(gStatisticsDescr(spStatictics.spIndustryCode, Val(.Rows(i).Item("Industry2From") & "")), 50)
+                    mStr = Left(gStatisticsDescr(iEnumClass.spStatictics.Industry, Val(.Rows(i).Item("Industry2From") & "")), 50)
                     sWork = mStr + GetSpace(60 - FindLen(mStr))
-                    mStr = Left(gStatisticsDescr(spStatictics.spIndustryCode, Val(.Rows(i).Item("Industry2To") & "")), 50)
+                    mStr = Left(gStatisticsDescr(iEnumClass.spStatictics.Industry, Val(.Rows(i).Item("Industry2To") & "")), 50)
                     sWork = sWork & mStr
                     If Trim(sWork) <> "" Then
                         Call StringToRs(mTblRS, sWork)
                     End If
-                    mStr = Left(gStatisticsDescr(spStatictics.spIndustryCode, Val(.Rows(i).Item("Industry3From") & "")), 50)
+                    mStr = Left(gStatisticsDescr(iEnumClass.spStatictics.Industry, Val(.Rows(i).Item("Industry3From") & "")), 50)
                     sWork = mStr + GetSpace(60 - FindLen(mStr))
-                    mStr = Left(gStatisticsDescr(spStatictics.spIndustryCode, Val(.Rows(i).Item("Industry3To") & "")), 50)
+                    mStr = Left(gStatisticsDescr(iEnumClass.spStatictics.Industry, Val(.Rows(i).Item("Industry3To") & "")), 50)
                     sWork = sWork & mStr
                     If Trim(sWork) <> "" Then
                         Call StringToRs(mTblRS, sWork)
@@ -115,23 +115,23 @@ Partial Public Class ClsReportHO
                     Call StringToRs(mTblRS, "")
                     Call StringToRs(mTblRS, sWork)
                     Call StringToRs(mTblRS, Replace(GetSpace(FindLen(sWork)), " ", "."))
-                    mStr = Left(gStatisticsDescr(spStatictics.spSchemeCode, Val(.Rows(i).Item("Scheme1From") & "")), 50)
+                    mStr = Left(gStatisticsDescr(iEnumClass.spStatictics.Scheme, Val(.Rows(i).Item("Scheme1From") & "")), 50)
                     sWork = mStr + GetSpace(60 - FindLen(mStr))
-                    mStr = Left(gStatisticsDescr(spStatictics.spSchemeCode, Val(.Rows(i).Item("Scheme1To") & "")), 50)
+                    mStr = Left(gStatisticsDescr(iEnumClass.spStatictics.Scheme, Val(.Rows(i).Item("Scheme1To") & "")), 50)
                     sWork = sWork & mStr
                     If Trim(sWork) <> "" Then
                         Call StringToRs(mTblRS, sWork)
                     End If
-                    mStr = Left(gStatisticsDescr(spStatictics.spSchemeCode, Val(.Rows(i).Item("Scheme2From") & "")), 50)
+                    mStr = Left(gStatisticsDescr(iEnumClass.spStatictics.Scheme, Val(.Rows(i).Item("Scheme2From") & "")), 50)
                     sWork = mStr + GetSpace(60 - FindLen(mStr))
-                    mStr = Left(gStatisticsDescr(spStatictics.spSchemeCode, Val(.Rows(i).Item("Scheme2To") & "")), 50)
+                    mStr = Left(gStatisticsDescr(iEnumClass.spStatictics.Scheme, Val(.Rows(i).Item("Scheme2To") & "")), 50)
                     sWork = sWork & mStr
                     If Trim(sWork) <> "" Then
                         Call StringToRs(mTblRS, sWork)
                     End If
-                    mStr = Left(gStatisticsDescr(spStatictics.spSchemeCode, Val(.Rows(i).Item("Scheme3From") & "")), 50)
+                    mStr = Left(gStatisticsDescr(iEnumClass.spStatictics.Scheme, Val(.Rows(i).Item("Scheme3From") & "")), 50)
                     sWork = mStr + GetSpace(60 - FindLen(mStr))
-                    mStr = Left(gStatisticsDescr(spStatictics.spSchemeCode, Val(.Rows(i).Item("Scheme3To") & "")), 50)
+                    mStr = Left(gStatisticsDescr(iEnumClass.spStatictics.Scheme, Val(.Rows(i).Item("Scheme3To") & "")), 50)
                     sWork = sWork & mStr
                     If Trim(sWork) <> "" Then
                         Call StringToRs(mTblRS, sWork)
@@ -182,7 +182,7 @@ Partial Public Class ClsReportHO
         End If
     End Function
 
-    Public Function gStatisticsDescr(ByVal gStatTp As spStatictics, ByVal intcode As Integer) As String
+    Public Function gStatisticsDescr(ByVal gStatTp As iEnumClass.spStatictics, ByVal intcode As Integer) As String
         Dim gTable As Data.DataTable = Nothing
         Dim dstat As dStatistics = Nothing
         Try

@@ -2,7 +2,7 @@ Imports CrystalDecisions.CrystalReports.Engine
 Imports CrystalDecisions.Shared
 
 Imports System.Data.OracleClient
-Imports iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 
 Partial Public Class ClsReportHO
     Inherits clsCommon

@@ -47,9 +47,9 @@ Public Class dCashWithdrawalRequest
         Try
             ' Only SQL Server and Oracle have a statement here. Both return max Auto plus 1, or 1
             ' on an empty table.
-            If DBType = EnumClass.DataBaseTypeEnum.DATABASE_TYPE_SQLSERVER Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 Strsql = " select isnull(max(Auto),0)+1 as Auto from CashWithdrawalRequest"
-            ElseIf DBType = EnumClass.DataBaseTypeEnum.DATABASE_TYPE_ORACLE Then
+            ElseIf DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 Strsql = " select nvl(max(Auto),0)+1 as Auto from CashWithdrawalRequest"
             End If
             rs = OpenDataTable(Strsql, tablename, True)

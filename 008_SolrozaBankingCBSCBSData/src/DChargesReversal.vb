@@ -47,7 +47,7 @@ Public Class dChargesReversal
         Dim Strsql As String = ""
         Dim rs As New DataTable
         Try
-            If DBType = EnumClass.DataBaseTypeEnum.DATABASE_TYPE_ORACLE Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 Strsql = " select nvl(max(Auto),0)+1 as Auto from ChargesReversal"
             Else
                 Strsql = " select isnull(max(Auto),0)+1 as Auto from ChargesReversal"
@@ -66,7 +66,7 @@ Public Class dChargesReversal
         Dim Strsql As String = ""
         Dim rs As New DataTable
         Try
-            If DBType = EnumClass.DataBaseTypeEnum.DATABASE_TYPE_ORACLE Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 Strsql = " select nvl(max(Batchid),0)+1 as Batchid from ChargesReversal"
             Else
                 Strsql = " select isnull(max(Batchid),0)+1 as Batchid from ChargesReversal"

@@ -29,7 +29,7 @@ Public Class dInspAuditLog
             Dim lAuto As Double
             ' Numbers are assigned here only on Oracle. On other database types, Added rows keep
             ' whatever Auto the caller set.
-            If DBType = EnumClass.DataBaseTypeEnum.DATABASE_TYPE_ORACLE Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 lAuto = Me.GetAutoNo()
                 For Each Row In rs.Rows
                     ' Only new rows get a number, so edited rows keep their Auto. If max Auto is
@@ -49,7 +49,7 @@ Public Class dInspAuditLog
         Dim Strsql As String = ""
         Dim rs As New DataTable
         Try
-            If DBType = EnumClass.DataBaseTypeEnum.DATABASE_TYPE_ORACLE Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 ' On an empty table, nvl turns the null max into 0, so the first number is 1.
                 Strsql = " select nvl(max(Auto),0)+1 as Auto from InspAuditLog"
 

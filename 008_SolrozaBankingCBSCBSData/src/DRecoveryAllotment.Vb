@@ -23,7 +23,7 @@ Public Class dRecoveryAllotment
             Dim Row As DataRow
             ' Postgress do not support Post CK
             Dim lAuto As Double
-            If DBType = EnumClass.DataBaseTypeEnum.DATABASE_TYPE_ORACLE Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 lAuto = Me.GetAutoNo()
                 For Each Row In rs.Rows
                     If Row.RowState = DataRowState.Added Then
@@ -41,7 +41,7 @@ Public Class dRecoveryAllotment
         Dim Strsql As String = ""
         Dim rs As New DataTable
         Try
-            If DBType = EnumClass.DataBaseTypeEnum.DATABASE_TYPE_ORACLE Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 Strsql = " select nvl(max(Auto),0)+1 as Auto from RecoveryAllotment"
             End If
             rs = OpenDataTable(Strsql, tablename, True)

@@ -47,7 +47,7 @@ Public Class dWaiveCharges
         Dim rs As New DataTable
         Try
             ' Oracle uses nvl and every other type uses isnull. Both give 1 on an empty table.
-            If DBType = EnumClass.DataBaseTypeEnum.DATABASE_TYPE_ORACLE Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 Strsql = " select nvl(max(Auto),0)+1 as Auto from WaiveCharges"
             Else
                 Strsql = " select isnull(max(Auto),0)+1 as Auto from WaiveCharges"

@@ -1,4 +1,4 @@
-Imports iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports System.Data.OracleClient
 Imports System.Environment
 Imports System.Security.AccessControl

@@ -10,7 +10,7 @@ Imports System.Web.HttpContext
 Imports LanvovexCKBarcode128
 Imports Solroza.Banking.CBS.CBSData.TypeList
 Imports System.Text.RegularExpressions
-Imports iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 
 #End Region
 

@@ -1,7 +1,7 @@
 Imports System.Data
 Imports System.Text.RegularExpressions
 Imports System.Data.SqlClient
-Imports iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports System.Text
 
 Imports Microsoft.VisualBasic

@@ -1,7 +1,7 @@
 Option Strict Off
 Option Explicit On
 
-Imports iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports System.Text
 Imports System.Web
 Imports CrystalDecisions.CrystalReports.Engine

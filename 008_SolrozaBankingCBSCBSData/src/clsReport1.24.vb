@@ -79,7 +79,7 @@ Partial Public Class ClsReport1
 			strQuery = strQuery & "select a.acno, " & _
 			" sum(case when m.type=15 then m.amount else 0 end) as TotChg, " & _
 			" sum(case when m.type=21 then m.amount else 0 end) as TotInt  "
-			If DBType = DataBaseTypeEnum.SQL Then
+			If DBType = DataBaseTypeEnum.SQLSERVER Then
 				strQuery = strQuery & " into " & strTmpTable
 			End If
 			strQuery = strQuery & " from monthlytransactions m, accounts a " & _
@@ -115,7 +115,7 @@ Partial Public Class ClsReport1
 			' Any authorised automatic posting of another type in the window puts the account
 			' here. The final query drops it from the report.
 			strQuery = strQuery & "select a.acno "
-			If DBType = DataBaseTypeEnum.SQL Then
+			If DBType = DataBaseTypeEnum.SQLSERVER Then
 				strQuery = strQuery & " into " & strTmpAcs
 			End If
 			strQuery = strQuery & " from monthlytransactions m, accounts a " & _
@@ -159,7 +159,7 @@ Partial Public Class ClsReport1
 			' opening balance, else 0. The closing balance is the first opening balance after the
 			' end date, else the last closing balance on or before it, else the clear balance,
 			' else 0.
-			If DBType = DataBaseTypeEnum.SQL Then
+			If DBType = DataBaseTypeEnum.SQLSERVER Then
 				strQuery = "select a.acno,a.name, " & _
 					 " opbal=isnull((select isnull((select top 1 openingbalance from balances where acno=a.acno and trndate>='" & strYearStartDate & "' order by trndate), " & _
 														"isnull((select top 1 closingbalance from balances where acno=a.acno and trndate<'" & strYearStartDate & "' order by trndate desc),(select openingbalance from accounts where acno=a.acno)))),0),   " & _
@@ -244,7 +244,7 @@ Partial Public Class ClsReport1
 					DropTableExist(strTmpTable, True)
 					DropTableExist(strTmpAcs, True)
 					DropTableExist(strTmpFinal, True)
-				Case DataBaseTypeEnum.SQL
+				Case DataBaseTypeEnum.SQLSERVER
 					cnClose()
 			End Select
 		End Try

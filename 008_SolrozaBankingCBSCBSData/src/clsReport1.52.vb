@@ -39,7 +39,7 @@ Partial Public Class ClsReport1
                     ' Both branches compare on the date part of PrintDateTime. A card printed at
                     ' any time on mToDate therefore falls inside the range.
                     mSQLStr = mSQLStr & " and to_date(A.PrintDateTime) Between to_date('" & GetDateStringForSQL(mFromDate, False) & "') and to_date('" & GetDateStringForSQL(mToDate, False) & "')"
-                Case DataBaseTypeEnum.MSSQL
+                Case DataBaseTypeEnum.SQLSERVER
                     mSQLStr = mSQLStr & " and convert(varchar(10),A.PrintDateTime,101) Between '" & GetDateStringForSQL(mFromDate, False) & "' and '" & GetDateStringForSQL(mToDate, False) & "'"
             End Select
             mDT = OpenDataTable(mSQLStr, "", True)
@@ -159,7 +159,7 @@ Partial Public Class ClsReport1
                    " a.trndate between  '" & GetDateStringForSQL(FromDate, False) & "' and '" & GetDateStringForSQL(ToDate, False) & "'" & _
                    " and a.AcNo in (" & AcNo & ") and a.AcNo = b.AcNo  group by " & _
                    " a.acno ,b.Name,month(a.trndate),year(a.trndate)  order by a.acno,b.Name,month(a.trndate),year(a.trndate) "
-            ElseIf DBType = DataBaseTypeEnum.MSSQL Then
+            ElseIf DBType = DataBaseTypeEnum.SQLSERVER Then
                 mSqlStr = " select a.Acno  ,  month(a.trndate) as Month1,year(a.trndate) as Year1, " & _
                      "0 as Overdue ,b.Name as AcName from overduehistory a,Accounts b where " & _
                      " a.trndate between  '" & GetDateStringForSQL(FromDate, False) & "' and '" & GetDateStringForSQL(ToDate, False) & "'" & _
@@ -192,7 +192,7 @@ Partial Public Class ClsReport1
             If Not IsSafeNumericList(AcNo) Then
                 Throw New ArgumentException("Invalid account number list.", "AcNo")
             End If
-            If DBType = DataBaseTypeEnum.MSSQL Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 mSqlStr = "Select AcNo, " & GetIsNullForSQL() & "(OverDue,0) as OverDue ,Month(TrnDate) as Month1 ,Year(Trndate) as Year1 from " & _
                     "overduehistory where  AcNo in (" & AcNo & ")" & _
                     " and TrnDate >= '" & GetDateStringForSQL(FromDate, False) & "'" & _

@@ -60,7 +60,7 @@ Partial Public Class ClsReport1
                 mstrCaption = mstrCaption & " For A/c Type between " & pFAcType & " and " & pTAcType
             End If
 
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.OracleDatabase Then ''For Oracle
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then ''For Oracle
                 strTmpTableName = "tmpSign" & Now.ToString("ssmmhhddYYYY")
             Else
                 ' On SQL Server the "#" prefix makes a session-local temporary table. Oracle gets
@@ -80,7 +80,7 @@ Partial Public Class ClsReport1
                     mStrSQL = " select a.acno,c.code as CustomerNumber,c.name,case when cs.Photo is null then 'No' else 'Yes' end as photo, " _
                 & " case when cs.sign is null then 'No' else 'Yes' end as Sign ,a.branchcode,a.Actype,at.alphacode "
 
-                    If DBType <> Enums.EnumClass.DataBaseTypeEnum.OracleDatabase Then
+                    If DBType <> Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
                         mStrSQL = mStrSQL & " into " & strTmpTableName
                     End If
                     mStrSQL = mStrSQL & "  from customer c,customersignatures cs ,accounts a,accounttype at  where " & mCondition2 _
@@ -106,13 +106,13 @@ Partial Public Class ClsReport1
                 & GetIsNullForSQL() & "(a.status,0) <> 9    " _
                 & mCondition & "  and c.code  between " & mStartCust & " and " & mEndCust & "   " & mCondition1
                 Else
-                    If DBType = Enums.EnumClass.DataBaseTypeEnum.OracleDatabase Then ''For Oracle
+                    If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then ''For Oracle
                         mStrSQL = mStrSQL & " create table " & strTmpTableName
                     End If
                     mStrSQL = " select a.acno,c.code as CustomerNumber,c.name,case when cs.Photo is null then 'No' else 'Yes' end as photo, " _
                     & " case when cs.sign is null then 'No' else 'Yes' end as Sign ,a.branchcode,a.Actype,at.alphacode "
 
-                    If DBType <> Enums.EnumClass.DataBaseTypeEnum.OracleDatabase Then
+                    If DBType <> Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
                         mStrSQL = mStrSQL & " into " & strTmpTableName
                     End If
                     mStrSQL = mStrSQL & " from customer c,customersignatures cs ,accounts a,accounttype at  where " & mCondition2 _
@@ -221,7 +221,7 @@ Partial Public Class ClsReport1
             blnUseSignServer = False
             ' Oracle holds an ordinary table, so it uses DropTableExist. SQL Server holds a
             ' temporary table, so it uses DropTempTableExist.
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.OracleDatabase Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
                 DropTableExist(strTmpTableName, True)
             Else
                 DropTempTableExist(strTmpTableName, True)

@@ -262,7 +262,7 @@ Partial Public Class ClsReport2
                 ' descriptions are taken only where langid is en-GB.
                 strSQL.Append(" a.BranchCode,acc.Descr," + GetIsNullForSQL() + "(acc.code,0) activitycode,am.npacode From Accounts a, Accounttype at , inpaparameter i , Accountmaster am ")
                 strSQL.Append(" left outer join accountcodes ac on am.acno = ac.acno left outer join activitycode acc on ac.activitycode = acc.code and acc.langid='en-GB' ")
-                strSQL.Append(" where a.status = " & Enums.AccountStatusEnum.NPA & " And a.actype = at.code ")
+                strSQL.Append(" where a.status = " & Enums.EnumClass.AccountStatusEnum.NPA & " And a.actype = at.code ")
                 ' Both account bounds are inclusive, and rows come sorted by account number.
                 strSQL.Append(" And am.acno = a.acno And am.npacode = i.code and a.acno between " & StAcNo & " and " & EndAcNo)
                 strSQL.Append(" order by a.acno")

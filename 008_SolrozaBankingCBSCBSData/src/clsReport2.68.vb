@@ -123,7 +123,7 @@ Partial Public Class ClsReport2
                 strsql += " and b.code between " & fromBranchCode & " and " & toBranchCode & ""
 
                 Select Case DBType
-                    Case EnumClass.DataBaseTypeEnum.MsSQL
+                    Case EnumClass.DataBaseTypeEnum.SQLSERVER
                         Select Case reportFor
                             Case 1
                                 ' The 00:00:00 and 23:59:59 bounds make a datetime column

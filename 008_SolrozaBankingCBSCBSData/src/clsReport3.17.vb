@@ -90,7 +90,7 @@ Partial Public Class clsReport3
                         ' of the latest Balances row on or before that date for this branch.
                         ' Example: rows dated the 28th and 30th, with a closing date of the 31st,
                         ' give the 30th's closingbalance.
-                        If DBType = DataBaseTypeEnum.OracleDatabase Then
+                        If DBType = DataBaseTypeEnum.ORACLE Then
 
                             mClosingBalance = " select closingbalance " _
                             & " from Balances where Acno = gl.AcNo and trndate <= '" & GetDateStringForSQL(mClosingDate, False) & "'" _
@@ -147,7 +147,7 @@ Partial Public Class clsReport3
                         ' the plain query below.
                         If mClosingDate = mworkingdate And mOpeningdate <> mworkingdate Then
 
-                            If DBType = DataBaseTypeEnum.OracleDatabase Then
+                            If DBType = DataBaseTypeEnum.ORACLE Then
 
                                 ' This is the only query that joins g, and it runs only when the
                                 ' closing date is the working date. The derived table g adds each
@@ -257,7 +257,7 @@ Partial Public Class clsReport3
                                 mAddSQLColumns = " , (" & mOpeningBalance & " ) as Openingbalance , (" & mClosingBalance & " ) as Closingbalance "
                             Else
 
-                                If DBType = DataBaseTypeEnum.OracleDatabase Then
+                                If DBType = DataBaseTypeEnum.ORACLE Then
                                     mAddSQLColumns = "  ," & GetIsNullForSQL() & "((select OpeningBalance " _
                                                     & " from Balances " _
                                                     & "where Acno = gl.AcNo and trndate <= '" & GetDateStringForSQL(mOpeningdate, False) & "'" _
@@ -343,7 +343,7 @@ Partial Public Class clsReport3
                             mFilter2 = " and BranchCode = " & mbranchcode & "  "
                         End If
                     Else
-                        If DBType = DataBaseTypeEnum.OracleDatabase Then
+                        If DBType = DataBaseTypeEnum.ORACLE Then
                             mClosingBalance = " select closingbalance " _
                             & " from Balances where Acno = gl.GLAcNo and trndate <= '" & GetDateStringForSQL(mClosingDate, False) & "'" _
                             & " and Branchcode = " & mbranchcode _
@@ -388,7 +388,7 @@ Partial Public Class clsReport3
                         End Try
 
                         If mClosingDate = mworkingdate And mOpeningdate <> mworkingdate Then
-                            If (DBType = DataBaseTypeEnum.OracleDatabase) Then
+                            If (DBType = DataBaseTypeEnum.ORACLE) Then
                                 ' Grouped layout: an account appears only if GLHeadFinalMapping
                                 ' maps it to a final group and sub-group that join through
                                 ' BalanceSheetSubGrpEntry to BalanceSheetHeadEntry. Unmapped
@@ -486,7 +486,7 @@ Partial Public Class clsReport3
 
                                 mAddSQLColumns = " , (" & mOpeningBalance & " ) as Openingbalance , (" & mClosingBalance & " ) as Closingbalance "
                             Else
-                                If (DBType = DataBaseTypeEnum.OracleDatabase) Then
+                                If (DBType = DataBaseTypeEnum.ORACLE) Then
                                     mAddSQLColumns = "  ," & GetIsNullForSQL() & "((select OpeningBalance " _
                                                 & " from Balances " _
                                                 & "where Acno = gl.GLAcNo and trndate <= '" & GetDateStringForSQL(mOpeningdate, False) & "'" _

@@ -51,7 +51,7 @@ Partial Public Class clsReport3
                 ' This condition is appended inside every balance subquery. It limits each
                 ' looked-up closing balance to the requested branch.
                 strAcCondtn = " and BranchCode = " & mbranchcode & "  "
-                If DBType = DataBaseTypeEnum.OracleDB Then
+                If DBType = DataBaseTypeEnum.ORACLE Then
 
 
                     ' The table name combines the time (hhmmss), a random 0 to 999 and the
@@ -66,7 +66,7 @@ Partial Public Class clsReport3
                     ' select rely on that same connection.
                     strTmpCompBal = "#TmpCompBal" & Now.ToString("hhmmss") & Int((Rnd() * 1000)) & terminalid
                 End If
-                If DBType = DataBaseTypeEnum.OracleDB Then
+                If DBType = DataBaseTypeEnum.ORACLE Then
                     ' Oracle builds a real table with CREATE TABLE AS SELECT. Its columns are
                     ' LiqCode, LiqDescr, regdescr and the seven balances, all shaped by the first
                     ' select of the union. Every balance is the latest closing balance on or
@@ -175,7 +175,7 @@ GetIsNullForSQL() & "((select top 1 closingbalance  from Balances where Acno = g
             ' from the log.
             AddToLog("GetLiquidityRep", sSql)
 
-            If DBType = DataBaseTypeEnum.OracleDB Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
                 ExecuteQuery(sSql, True, 180)
             Else
                 ExecuteQuery(sSql, False, 180)
@@ -231,7 +231,7 @@ GetIsNullForSQL() & "((select top 1 closingbalance  from Balances where Acno = g
                     ExecuteQuery(sSql, False, 180)
                 Catch exsql As Exception
                 End Try
-                If DBType = DataBaseTypeEnum.SQLDB Then
+                If DBType = DataBaseTypeEnum.SQLSERVER Then
                     ' SQL Server form. The UPDATE ... FROM joins baseline totals (a, liqcode 1)
                     ' with source totals (b). Each day becomes abs(b) * 100 / abs(a). For example,
                     ' a Saturday source of 150,000 over a baseline of 2,000,000 gives 7.5. A zero
@@ -253,7 +253,7 @@ GetIsNullForSQL() & "((select top 1 closingbalance  from Balances where Acno = g
 " (select LiqCode,LiqDescr,sum(saturdaybal) as SatBal,sum(Fridaydaybal)as FriBal,sum(Thursdaybal)as ThurBal,sum(Wednesdaybal)as WedBal,sum(Tuesdaybal)as TuesBal,sum(MondayBal)as MonBal,sum(SundayBal)as SunBal from " & strTmpCompBal & _
          " where liqcode = " & IIf(intInnerCntr = 6, intInnerCntr - 4, intInnerCntr - 3) & " group by LiqCode,LiqDescr ) b " & _
           " where " & strTmpCompBal & ".liqcode = " & intInnerCntr & "  "
-                ElseIf DBType = DataBaseTypeEnum.OracleDB Then
+                ElseIf DBType = DataBaseTypeEnum.ORACLE Then
                     ' Oracle form. Each column is set from its own scalar subquery over the same a
                     ' and b. If a or b has no rows, the subquery yields NULL and the column
                     ' becomes NULL, not zero. Because a and b are grouped by LiqDescr, each
@@ -303,7 +303,7 @@ GetIsNullForSQL() & "((select top 1 closingbalance  from Balances where Acno = g
         " where liqcode = " & IIf(intInnerCntr = 6, intInnerCntr - 4, intInnerCntr - 3) & " group by LiqCode,LiqDescr ) b ) " & _
           " where " & strTmpCompBal & ".liqcode = " & intInnerCntr & "  "
                 End If
-                If DBType = DataBaseTypeEnum.OracleDB Then
+                If DBType = DataBaseTypeEnum.ORACLE Then
                     ExecuteQuery(sSql, True, 180)
                 Else
                     ExecuteQuery(sSql, False, 180)

@@ -55,7 +55,7 @@ Partial Public Class clsReport3
                 If reportFor = 4 Then 'ENObForEmail
 
                     Select Case DBType
-                        Case EnumClass.DataBaseTypeEnum.OraDB
+                        Case EnumClass.DataBaseTypeEnum.ORACLE
                             ' Oracle gets a real table here, so the name must not collide between
                             ' concurrent runs. It combines 12-hour time down to hundredths, a
                             ' random 0-999 and the terminal. At 10:15:30.42 with Rnd 0.5 on
@@ -79,7 +79,7 @@ Partial Public Class clsReport3
                                 strSQL.Append(" and s.acno between " & mlngStAcNo & " and " & mlngEnAcNo)
                             End If
                             ExecuteQuery(strSQL.ToString, True, 180)
-                        Case EnumClass.DataBaseTypeEnum.SqlDB
+                        Case EnumClass.DataBaseTypeEnum.SQLSERVER
                             ' The # prefix makes a session-local table. It is not dropped here;
                             ' the Finally block calls cnClose instead.
                             TbChangeHistory = "#STMBYEMAIL" & Now.ToString("hhmmssff") & Int(Rnd() * 1000) & terminalid
@@ -106,7 +106,7 @@ Partial Public Class clsReport3
                     ' The builder is reused, so it is cleared before the report query is built.
                     strSQL.Length = 0
                     Select Case DBType
-                        Case EnumClass.DataBaseTypeEnum.SqlDB
+                        Case EnumClass.DataBaseTypeEnum.SQLSERVER
                             ' NewValue follows the change-history convention where '1' means
                             ' switched on. A history row with disabled 9 gives 1 and disabled 0
                             ' gives 0. With no history, status 0 gives 1 and status 9 gives 0. Any
@@ -114,7 +114,7 @@ Partial Public Class clsReport3
                             ' OldValue is the history's disabled value, or 0.
                             strSQL.Append(" select distinct c.branchcode,C.Code,C.Name, u1.alphacode as OPRAlpha, u2.alphacode as SPRAlpha, " & isnullStr & "(hs.trndate,s.entrydate) corrdate,0 BatchId, 0 TableCode,0 FieldCode,   cast(" & isnullStr & "(hs.disabled,0)  as varchar) OldValue,cast(" & isnullStr & "(case hs.disabled when 0 then 0 when 9 then 1 else (case s.status when 0 then 1 when 9 then 0 end) end,s.status) as varchar) NewValue  ,'' OldDesc,'' NewDesc,s.Oprator,s.spr,s.entryNode," & isnullStr & "(hs.trndate,s.entrydate) CorrsysDate,   '' OldProv1,'' OldProvD1,'' NewProv1,'' NewProvD1,   '' OldProv2,'' OldProvD2,'' NewProv2,'' NewProvD2,  '' OldCell1,''  OldCellD1,'' NewCell1,'' NewCellD1,  '' OldCell2,''  OldCellD2,'' NewCell2,'' NewCellD2 ,s.acno,case " & GetIsNullForSQL() & "(s.frequency,0) when 0 then 'Not Set' when 1 then 'Daily' when 2 then 'Weekly' when 3 then 'Monthly' when 4 then 'Quarterly' end frequency,s.emailid ")
 
-                        Case EnumClass.DataBaseTypeEnum.OraDB
+                        Case EnumClass.DataBaseTypeEnum.ORACLE
                             ' Oracle requires a length on varchar casts; otherwise this matches
                             ' the SQL Server query.
                             strSQL.Append(" select distinct c.branchcode,C.Code,C.Name, u1.alphacode as OPRAlpha, u2.alphacode as SPRAlpha, " & isnullStr & "(hs.trndate,s.entrydate) corrdate,0 BatchId, 0 TableCode,0 FieldCode,   cast(" & isnullStr & "(hs.disabled,0)  as varchar(12)) OldValue,cast(" & isnullStr & "(case hs.disabled when 0 then 0 when 9 then 1 else (case s.status when 0 then 1 when 9 then 0 end) end,s.status) as varchar(12)) NewValue  ,'' OldDesc,'' NewDesc,s.Oprator,s.spr,s.entryNode," & isnullStr & "(hs.trndate,s.entrydate) CorrsysDate,   '' OldProv1,'' OldProvD1,'' NewProv1,'' NewProvD1,   '' OldProv2,'' OldProvD2,'' NewProv2,'' NewProvD2,  '' OldCell1,''  OldCellD1,'' NewCell1,'' NewCellD1,  '' OldCell2,''  OldCellD2,'' NewCell2,'' NewCellD2 ,s.acno,case " & GetIsNullForSQL() & "(s.frequency,0) when 0 then 'Not Set' when 1 then 'Daily' when 2 then 'Weekly' when 3 then 'Monthly' when 4 then 'Quarterly' end frequency,s.emailid ")
@@ -132,7 +132,7 @@ Partial Public Class clsReport3
 
                     Select Case DBType
 
-                        Case EnumClass.DataBaseTypeEnum.SqlDB
+                        Case EnumClass.DataBaseTypeEnum.SQLSERVER
                             Select Case mUnMark
                                 Case 0 ' ON
                                     strSQL.Append(" and (convert(varchar(12),s.entrydate,101) between '" & GetDateStringForSQL(mFDate, False) & "'  and '" & GetDateStringForSQL(mTdate, False) & "')  ")
@@ -142,7 +142,7 @@ Partial Public Class clsReport3
                                     strSQL.Append(" and ((convert(varchar(12),s.entrydate,101) between '" & GetDateStringForSQL(mFDate, False) & "'  and '" & GetDateStringForSQL(mTdate, False) & "') or  ")
                                     strSQL.Append(" (hs.trndate between '" & GetDateStringForSQL(mFDate, False) & "'  and '" & GetDateStringForSQL(mTdate, False) & "')) ")
                             End Select
-                        Case EnumClass.DataBaseTypeEnum.OraDB
+                        Case EnumClass.DataBaseTypeEnum.ORACLE
                             Select Case mUnMark
                                 Case 0 ' ON
                                     strSQL.Append(" and (s.entrydate between '" & GetDateStringForSQL(mFDate, False) & "'  and '" & GetDateStringForSQL(mTdate, False) & "')  ")
@@ -160,7 +160,7 @@ Partial Public Class clsReport3
 
                     Select Case DBType
 
-                        Case EnumClass.DataBaseTypeEnum.SqlDB
+                        Case EnumClass.DataBaseTypeEnum.SQLSERVER
                             ' The branch is read from the first four characters of the account
                             ' number, so 1234000056789 counts as branch 1234. Head office sees the
                             ' branch range; any other branch sees only its own.
@@ -170,7 +170,7 @@ Partial Public Class clsReport3
                                 strSQL.Append(" and substring(CAST(S.acno AS VARCHAR),1,4) = " & mBranchCode)
                             End If
 
-                        Case EnumClass.DataBaseTypeEnum.OraDB
+                        Case EnumClass.DataBaseTypeEnum.ORACLE
                             If mBranchCode = HOBRANCHCODE Then
                                 strSQL.Append(" and substr(CAST(S.acno AS VARCHAR(13)),1,4) between " & mlngStBranch & " and " & mlngEnBranch)
                             Else
@@ -219,7 +219,7 @@ Partial Public Class clsReport3
                     nwCHTableCode = 0
 
                     Select Case DBType
-                        Case EnumClass.DataBaseTypeEnum.OraDB
+                        Case EnumClass.DataBaseTypeEnum.ORACLE
 
                             ' Table and field numbers are looked up by name, taking the first row
                             ' if names repeat.
@@ -252,7 +252,7 @@ Partial Public Class clsReport3
 
                             ExecuteQuery(strSQL.ToString, True, 180)
 
-                        Case EnumClass.DataBaseTypeEnum.SqlDB
+                        Case EnumClass.DataBaseTypeEnum.SQLSERVER
 
                             nwCHTableCode = ExecuteScalar("select top 1 tablenumber from tableandfieldnames where lower(tablename)='customer'", True)
                             nwCHFieldCode = ExecuteScalar("select top 1 fieldnumber from tableandfieldnames where lower(tablename)='customer' and upper(fieldname)='" & mStrField & "'", True)
@@ -295,7 +295,7 @@ Partial Public Class clsReport3
 
                             Select Case mBnkNature
 
-                                Case enumBankNature.Ex_Im_Bank 'Following Query If Bank Nature is Trade Finance
+                                Case BankNatureEnum.Ex_Im_Bank 'Following Query If Bank Nature is Trade Finance
 
                                     ' The comma join puts Customer after the outer joins. The
                                     ' optional accounts join hangs off c, so a customer with
@@ -407,9 +407,9 @@ Partial Public Class clsReport3
             ' SQL Server temp tables are tied to the session, which is why the connection is
             ' closed instead.
             Select Case DBType
-                Case EnumClass.DataBaseTypeEnum.OraDB
+                Case EnumClass.DataBaseTypeEnum.ORACLE
                     DropTableExist(TbChangeHistory, True)
-                Case EnumClass.DataBaseTypeEnum.SqlDB
+                Case EnumClass.DataBaseTypeEnum.SQLSERVER
                     cnClose()
             End Select
         End Try

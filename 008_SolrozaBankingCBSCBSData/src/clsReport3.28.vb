@@ -193,7 +193,7 @@ Partial Public Class clsReport3
         Try
             If cr.GetReport(13626, RptFileTypeEnum.CrystalReport, True) = True Then
                 Select Case DBType
-                    Case DataBaseTypeEnum.SQL
+                    Case DataBaseTypeEnum.SQLSERVER
                         ' The time stamp plus a 0-999 random suffix gives each call its own temp
                         ' table name, e.g. "#tmpDirectChgEntry" & "10153025" & "417". The leading
                         ' # makes it a SQL Server local temp table.

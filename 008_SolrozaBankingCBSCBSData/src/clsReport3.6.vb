@@ -78,7 +78,7 @@ Partial Public Class clsReport3
             ' Server uses datediff(day, …). Both compare that day count against
             ' AccountType.dormentperiod. The same column names must come out of both branches
             ' because the print lines below read them by name.
-            If DBType = EnumClass.DataBaseTypeEnum.OracleDB Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 ' Status 2, 7 and 8 feed the Inoperative, Withdrawl Stoped and Operation Stoped
                 ' columns. Basetype 3 rows are printed as current accounts, and basetype 2 with
                 ' actype 5 as saving. Dormant figures leave out status 9.
@@ -162,7 +162,7 @@ Partial Public Class clsReport3
             blnCurrency = StringToRs(rsTemp, "8.  Bank Guarantee Status       Opening        New Issued           Ren.Due              Total")
             blnCurrency = StringToRs(rsTemp, "----------------------------------------------------------------------------------------------")
 
-            If DBType = EnumClass.DataBaseTypeEnum.OracleDB Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 ' On Oracle the opening count sits beside the b and c subqueries as an aggregate,
                 ' so the statement groups by b.new and c.clos to be legal. Because of that GROUP
                 ' BY, an empty outer set (no live guarantee issued before StDate) returns no row
@@ -195,7 +195,7 @@ Partial Public Class clsReport3
                 End If
             End If
 
-            If DBType = EnumClass.DataBaseTypeEnum.OracleDB Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 strSql = " select sum(amount) as tot,b.new,c.clos  from GuaranteeIssue a," & _
                 "(select sum(amount) as new from  GuaranteeIssue  where nvl(status,0) <> 9 and branchcode =" & BrCode & " and issuedate between '" & _
                 GetDateStringForSQL(StDate, False) & "' and '" & GetDateStringForSQL(Enddate, False) & "') b, " & _
@@ -238,7 +238,7 @@ Partial Public Class clsReport3
             ' Opening is live deposits matured before StDate. New is live deposits maturing within
             ' the period. clos is deposits closed with status 9 after maturity, with the closing
             ' date inside the period.
-            If DBType = EnumClass.DataBaseTypeEnum.OracleDB Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 strSql = " select count(*) as tot,b.new,c.clos from depositmaster a, " & _
                 "(select count(*) as new from depositmaster  where branchcode =" & BrCode & " and nvl(status,0) <> 9 and maturitydate between  '" & _
                 GetDateStringForSQL(StDate, False) & "' and '" & GetDateStringForSQL(Enddate, False) & "') b ," & _
@@ -263,7 +263,7 @@ Partial Public Class clsReport3
 
             blnCurrency = StringToRs(rsTemp, "        No.of A/c's   " & setStrVal(rsrep.Rows(0).Item("tot"), 15, 0) & setStrVal(rsrep.Rows(0).Item("New"), 16, 0) & setStrVal(rsrep.Rows(0).Item("clos"), 16, 0) & setStrVal(dblAmount, 16, 0))
 
-            If DBType = EnumClass.DataBaseTypeEnum.OracleDB Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 strSql = " select sum(maturityamount) as tot,b.new,c.clos from depositmaster a, " & _
                 " (select sum(maturityamount) as new from depositmaster  where branchcode =" & BrCode & " and nvl(status,0) <> 9 and maturitydate between  '" & _
                 GetDateStringForSQL(StDate, False) & "' and '" & GetDateStringForSQL(Enddate, False) & "') b , " & _
@@ -362,7 +362,7 @@ Partial Public Class clsReport3
             blnCurrency = StringToRs(rsTemp, "        _____________________________________________________________________________________")
             blnCurrency = StringToRs(rsTemp, "16. Customer Cr. Line Status          Opening          Sanctioned         Exhausted       ")
 
-            If DBType = EnumClass.DataBaseTypeEnum.OracleDB Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 strSql = " select count(*) as amt,b.used,c.new  from CustomerCreditLine a, " & _
                 " (select count(*) as used from CustomerCreditLine  where usedamount > 0 and branchcode =" & BrCode & " and startdate < '" & _
                 GetDateStringForSQL(StDate, False) & "') b, " & _
@@ -387,7 +387,7 @@ Partial Public Class clsReport3
                 End If
             End If
 
-            If DBType = EnumClass.DataBaseTypeEnum.OracleDB Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 strSql = " select sum(amount) as amt,b.used,c.new from CustomerCreditLine a, " & _
                  " (select sum(usedamount) as used from CustomerCreditLine where usedamount > 0 and branchcode =" & BrCode & " and startdate < '" & GetDateStringForSQL(StDate, False) & "') b, " & _
                  " (select sum(amount) as new from CustomerCreditLine where branchcode =" & BrCode & " and startdate = '" & _
@@ -557,7 +557,7 @@ Partial Public Class clsReport3
             blnCurrency = StringToRs(rsTemp, "25. Profit / Loss Status             Todays                              Upto Date    ")
             blnCurrency = StringToRs(rsTemp, "                           Income           Expenses              Income             Expenses          Net Position")
 
-            If DBType = EnumClass.DataBaseTypeEnum.OracleDB Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 ' The two acno ranges are adjacent and must not overlap. The lower range feeds
                 ' expence and the upper range feeds income. The same ranges are repeated in the
                 ' upto-date query at 508, so change both together.
@@ -579,7 +579,7 @@ Partial Public Class clsReport3
                 End If
             End If
 
-            If DBType = EnumClass.DataBaseTypeEnum.OracleDB Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 strSql = " select sum(closingbalance) as income,b.expence " & _
                 " from branchglpl a, (select sum(closingbalance) as expence  from branchglpl where branchcode = " & BrCode & _
                 " and acno between 9999002000001 and 9999002050000) b " & _
@@ -605,7 +605,7 @@ Partial Public Class clsReport3
             blnCurrency = StringToRs(rsTemp, "        _______________________________________________________________________________")
             blnCurrency = StringToRs(rsTemp, "26. Cashier Status                       Receipt            Payment             Closing")
 
-            If DBType = EnumClass.DataBaseTypeEnum.OracleDB Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 strSql = "select sum(amount) cr, b.dr,c.bal from dailytransactions a, " & _
                 " (select sum(amount) as dr from dailytransactions where branchcode =" & BrCode & _
                 " and authorised =1 and nvl(status,0) =0 and type <26 and crdr = 4) b , " & _
@@ -633,7 +633,7 @@ Partial Public Class clsReport3
             End If
 
 
-            If DBType = EnumClass.DataBaseTypeEnum.OracleDB Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 strSql = "select count(*) cr,b.dr from dailytransactions a, " & _
                 " (select count(*) as dr from dailytransactions where branchcode =" & BrCode & _
                 " and authorised =1 and nvl(status,0) =0 and type <26 and crdr = 4) b " & _
@@ -660,7 +660,7 @@ Partial Public Class clsReport3
             ' (status 9). cnt counts live ones deposited before StDate. totcnt counts all
             ' deposited before StDate. They are printed as cnt, pcnt, totcnt under Issued, Paid
             ' and Upto Date.
-            If DBType = EnumClass.DataBaseTypeEnum.OracleDB Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 strSql = " select count(*) as pcnt,b.totcnt,c.cnt from depositmaster a, " & _
                 " (select count(*) as totcnt from depositmaster where branchcode =" & BrCode & _
                 " and fdrprinted >1 and depositdate < '" & GetDateStringForSQL(StDate, False) & _
@@ -684,7 +684,7 @@ Partial Public Class clsReport3
             End If
 
 
-            If DBType = EnumClass.DataBaseTypeEnum.OracleDB Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 strSql = " select sum(depositamount) as pamt,b.totamt,c.amt from depositmaster a, " & _
                 "(select sum(depositamount) as totamt from depositmaster  where branchcode =" & BrCode & _
                 " and fdrprinted >1 and depositdate < '" & GetDateStringForSQL(StDate, False) & "') b, " & _
@@ -709,7 +709,7 @@ Partial Public Class clsReport3
             blnCurrency = StringToRs(rsTemp, "        _____________________________________________________________________________________")
             blnCurrency = StringToRs(rsTemp, "28. NPA  Status              No.of A/c      Interest Amt.          Provision Amt.")
 
-            If DBType = EnumClass.DataBaseTypeEnum.OracleDB Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 ' There is one UNION ALL branch per account group: basetype 2 and 3, basetype 4,
                 ' and basetype 5. Each branch is an ungrouped aggregate, so all three lines always
                 ' print. The group labels are padded literals that setStrLen fits to 15 characters
@@ -773,7 +773,7 @@ Partial Public Class clsReport3
                 End If
             End If
             blnCurrency = StringToRs(rsTemp, "31. Utility Collections")
-            If DBType = EnumClass.DataBaseTypeEnum.OracleDB Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 strSql = " select l.instrumentfrom ,count(*) as cnt,sum(amount) as amt,m.name,n.bal " & _
                 " from (select a.trndate,a.acno,a.amount,a.crdr,a.type,a.particulars,a.chequenumber,a.chequedate,a.vouchernumber,  a.scrollid,a.entrytime,a.authorised,b.Favouring , b.BCRemarks, b.RemmiterName, " & _
                 " d.servicetype , d.Descr, b.InstrumentFrom  from dailytransactions a,trnremitdetails b,glpl c,utilityMaster d  Where a.acno = b.acno" & _
@@ -919,7 +919,7 @@ Partial Public Class clsReport3
             blnCurrency = StringToRs(rsTemp, "        ___________________________________________________________________________________")
             blnCurrency = StringToRs(rsTemp, "44. Vouchers        Credit                                       Debit")
             blnCurrency = StringToRs(rsTemp, "           Cash       Clearing      Transfer         Cash       Clearing     Transfer    Todays's ")
-            If DBType = EnumClass.DataBaseTypeEnum.OracleDB Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 ' Each crdr value gets one row, and the fields are printed left to right in crdr
                 ' order. The ORDER BY is what lines the figures up under Cash, Clearing and
                 ' Transfer for credit, then debit. A crdr value with no vouchers today produces no

@@ -34,7 +34,7 @@ Partial Public Class clsReport4
                         ' an earlier run may have left it behind. On other databases a # temp
                         ' table is used, which is scoped to the session. The terminal suffix keeps
                         ' concurrent terminals apart.
-                        If DBType = ENUMClass.DataBaseTypeEnum.OracleDB Then
+                        If DBType = ENUMClass.DataBaseTypeEnum.ORACLE Then
                             TmptableName = "tmpNominalShare" & terminalid
                             DropTableExist(TmptableName, True)
                         Else
@@ -96,7 +96,7 @@ Partial Public Class clsReport4
                         ' this line removes it.
                         sSql = sSql & "  And (ISNULL(a.MemberType ,0))<>0  "
 
-                        If DBType = ENUMClass.DataBaseTypeEnum.OracleDB Then
+                        If DBType = ENUMClass.DataBaseTypeEnum.ORACLE Then
                             ExecuteQuery(sSql, True, 180)
                         Else
                             ExecuteQuery(sSql, False, 180)
@@ -106,7 +106,7 @@ Partial Public Class clsReport4
                         ' date. Two accounts with the same latest closing date both come through.
                         sSql = "select * from " & TmptableName & "  t,(select code,max(closingdate) as Closedate from " & TmptableName & "  group by code) b where t.code =b.code and t.closingdate =b.closedate "
                     ElseIf acStatus = 1 Then
-                        If DBType = ENUMClass.DataBaseTypeEnum.OracleDB Then
+                        If DBType = ENUMClass.DataBaseTypeEnum.ORACLE Then
                             TmptableName = "tmpNominalShare" & terminalid
                             DropTableExist(TmptableName, True)
                         Else
@@ -161,7 +161,7 @@ Partial Public Class clsReport4
                         End If
                         sSql = sSql & "  And (ISNULL(a.MemberType ,0))<>0  "
 
-                        If DBType = ENUMClass.DataBaseTypeEnum.OracleDB Then
+                        If DBType = ENUMClass.DataBaseTypeEnum.ORACLE Then
                             ExecuteQuery(sSql, True, 180)
                         Else
                             ExecuteQuery(sSql, False, 180)

@@ -66,7 +66,7 @@ Partial Public Class clsReport4
                 ' balance of the first later balances row. Failing both, it is the account's
                 ' opening balance. TOP is not Oracle syntax, so this branch finds the first later
                 ' date with MIN(TrnDate).
-                If DBType = EnumClass.DataBaseTypeEnum.OracleDB Then
+                If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                     strSubsql = " SELECT DISC.Acno, DISC.DisbNo, DISC.DisbDate, DISC.DisbAmount, DISC.ActualDate, DISC.ActualAmount, DISC.Operator, DISC.Supervisor, DISC.Authorised, " & _
                               " DISC.BranchCode, DISC.UsedAmount, AC.Name, U.AlphaCode AS OPR, U1.AlphaCode AS SPR, la.SecurityCode, SecurityNature.Descr AS SecNature, " & _
                               GetIsNullForSQL() & " ((select closingbalance from balances where  trndate ='" & GetDateStringForSQL(ToDate, False) & "' and acno = disc.acno), " & _

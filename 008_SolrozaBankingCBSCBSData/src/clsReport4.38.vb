@@ -56,14 +56,14 @@ Partial Public Class clsReport4
                 ' The terminal id suffix gives each terminal its own staging table. On SQL Server
                 ' the # prefix makes it a session-local temporary table. On Oracle it is an
                 ' ordinary table and must be dropped explicitly.
-                If DBType = EnumClass.DataBaseTypeEnum.DBORACLE Then
+                If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                     tablename = "tmpCrCashReg" & terminalid.ToString
                 Else
                     tablename = "#tmpCrCashReg" & terminalid.ToString
                 End If
                 ' Any leftover table with this name is removed first, because CREATE TABLE AS and
                 ' SELECT INTO both fail if the table already exists.
-                If DBType = EnumClass.DataBaseTypeEnum.DBORACLE Then
+                If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                     DeleteDummyTable(tablename)
                 Else
                     DropTempTableExist(tablename, False)
@@ -94,7 +94,7 @@ Partial Public Class clsReport4
                 ' StockNotSubmitted is that count minus the number of stock statements with
                 ' BookDebts in the range, so 3 months with 2 statements gives 1. An account with
                 ' no statement in the range has no NoSub row, so the value is null.
-                If DBType = EnumClass.DataBaseTypeEnum.DBORACLE Then
+                If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                     STR = "Create Table " & tablename & " as " & _
                             "SELECT A.BranchCode, A.Acno, A.Actype, A.BaseType, A.CustomerNumber, " & _
                             "A.Name, A.OpeningDate, Cust.Name AS CustomerName, Cust.ShortName, " & _
@@ -220,7 +220,7 @@ Partial Public Class clsReport4
                     " order by a.acno "
 
                 End If
-                If DBType = EnumClass.DataBaseTypeEnum.DBORACLE Then
+                If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                     ExecuteQuery(STR, True, 180)
                 Else
                     ExecuteQuery(STR, False, 180)
@@ -228,7 +228,7 @@ Partial Public Class clsReport4
                 ' The primary key requires one row per AcNo. If the select produced any account
                 ' twice, this statement fails and the report stops.
                 STR = "alter table " & tablename & " ADD CONSTRAINT PK_" & tablename & " primary key(AcNo) "
-                If DBType = EnumClass.DataBaseTypeEnum.DBORACLE Then
+                If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                     ExecuteQuery(STR, True, 180)
                 Else
                     ExecuteQuery(STR, False, 180)
@@ -240,7 +240,7 @@ Partial Public Class clsReport4
                 ' The average-balance procedure writes into this per-terminal table. The table is
                 ' cleared before the loop and again after each account, so each read sees only the
                 ' current account's result.
-                If DBType = EnumClass.DataBaseTypeEnum.DBORACLE Then
+                If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                     DeleteDummyTable("TmpAvgBalForCrCashReg" & terminalid.ToString)
                 Else
                     DropTableExist("TmpAvgBalForCrCashReg" & terminalid.ToString, False)
@@ -248,7 +248,7 @@ Partial Public Class clsReport4
                 For Each dRow As DataRow In tblData.Rows
                     product = FindProduct(dRow.Item("AcNo"), FromDate, ToDate)
                     dRow.Item("Product") = product
-                    If DBType = EnumClass.DataBaseTypeEnum.DBORACLE Then
+                    If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
 
                         cmd = New OracleCommand
                         ' Passing the same AcNo as both bounds limits the procedure to the current
@@ -275,7 +275,7 @@ Partial Public Class clsReport4
                         tmpTable = OpenDataTableWithStoredProc("vstlspCalc_Avg_Bal", dbParamater, False, 0, False)
 
                     End If
-                    If DBType = EnumClass.DataBaseTypeEnum.DBORACLE Then
+                    If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
 
                         ' RowNum < 2 is the Oracle counterpart of Top 1, so only the first result
                         ' row is read.
@@ -289,7 +289,7 @@ Partial Public Class clsReport4
                         dRow.Item("AvgBal") = Val(tmpTable.Rows(0).Item("avgbalance") & "")
                     End If
                     dbParamater = Nothing
-                    If DBType = EnumClass.DataBaseTypeEnum.DBORACLE Then
+                    If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                         DeleteDummyTable("TmpAvgBalForCrCashReg" & terminalid.ToString)
                     Else
                         DropTableExist("TmpAvgBalForCrCashReg" & terminalid.ToString, False)
@@ -324,7 +324,7 @@ Partial Public Class clsReport4
 
             For i = 0 To J - 1
 
-                If DBType = EnumClass.DataBaseTypeEnum.DBORACLE Then
+                If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                     cmd = New OracleCommand
 
                     cmd.CommandText = "lanvovex_stockSubmittedString"

@@ -4,7 +4,7 @@ Imports System
 Imports System.Data
 Imports System.Data.OleDb
 Imports System.Data.OracleClient
-Imports iCBSEnum = iCBSEnums
+Imports iCBSEnum = Solroza.Banking.CBS.Enums
 Imports System.Math
 Imports Solroza.Banking.CBS.Enums
 Imports Solroza.Banking.CBS.Enums.EnumClass

@@ -34,7 +34,7 @@ Partial Public Class clsReport4
             ' If the template does not load, dt stays an empty new table. The no-data path below
             ' then returns Nothing with blnData False.
             If Rpt.GetReport(10143, EnumClass.RptFileTypeEnum.Reports, True) = True Then
-                If DBType = DataBaseTypeEnum.OracleDB Then
+                If DBType = DataBaseTypeEnum.ORACLE Then
                     ' TotOutStandingAmt falls back in three steps. First it takes the account's
                     ' closing balance on pEndDate. If there is no row for that date, it takes the
                     ' opening balance of the earliest later balances row. Failing both, it uses
@@ -179,7 +179,7 @@ Partial Public Class clsReport4
             Dim newci As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentUICulture
             langid = newci.TextInfo.CultureName
             If Rpt.GetReport(10146, EnumClass.RptFileTypeEnum.Reports, True) = True Then
-                If DBType = DataBaseTypeEnum.OracleDB Then
+                If DBType = DataBaseTypeEnum.ORACLE Then
                     ' InstFrequency maps 30 to Months, 60 to Bi-Months, 90 to Quarterly, 180 to
                     ' Half-Yearly and 1 to Daily. Any other value is shown as Yearly.
                     sqls = " Select A.Acno, A.Name as AccountName " & _

@@ -119,7 +119,7 @@ Partial Public Class clsReport4
 
             dsAccounts = New dStatistics
 
-            strStatTable = dsAccounts(CType(SelStatisticCode, EnumClass.spStatictics))
+            strStatTable = dsAccounts(CType(SelStatisticCode, iEnumClass.spStatictics))
             If objRpt.GetReport(10157, CType(1, EnumClass.RptFileTypeEnum), True) = True Then
 
                 If mFDAcTYpe = 0 Then

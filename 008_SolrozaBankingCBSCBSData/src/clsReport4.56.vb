@@ -84,7 +84,7 @@ Partial Public Class clsReport4
                 End If
                 ' On MSSQL the # prefix makes it a session temp table. The terminal id suffix
                 ' keeps concurrent terminals from reading each other's rows.
-                If DBType = EnumClass.DataBaseTypeEnum.MSSQL Then
+                If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     tableName = "#LoanOverDue" & mTerminalId
                 Else
                     tableName = "LoanOverDue" & mTerminalId

@@ -64,7 +64,7 @@ Partial Public Class clsReport4
 
             ' Oracle and SQL Server need different column types. Column names must match those
             ' filled into irr below and the fields of report 10194.
-            If DBType = DataBaseTypeEnum.OracleClient Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
                 StrDepAc = "CREATE TABLE [" & repTable & "] (" & "AcNo Number NULL," & _
                        "Name varchar(100) NULL," & _
                        "Actype Number,LoanTypeName varchar(100) NULL, " & _
@@ -389,7 +389,7 @@ Partial Public Class clsReport4
                           " from trnaudit t " & _
                           " inner join ATMSwitchMsgDetails s on s.auto = t.auto " & _
                           " left outer join currency Cr on cr.Numcode = s.field49 " & _
-                          " left outer join mastercardaccounts mc on " & IIf(DBType = DataBaseTypeEnum.OracleClient, "Substr(t.cardno,0,8)", "left(t.cardno,8)") & " = mc.binseries  " & _
+                          " left outer join mastercardaccounts mc on " & IIf(DBType = DataBaseTypeEnum.ORACLE, "Substr(t.cardno,0,8)", "left(t.cardno,8)") & " = mc.binseries  " & _
                           " where t.actioncode=0 and t.businessdate between '" & GetDateStringForSQL(mTrnDate, False) & "' and '" & GetDateStringForSQL(mToTrndate, False) & "' and t.auto > 0 and " & GetIsNullForSQL() & "(mc.cardtype,0) <> 99 " & StrCurr & " " & _
                           " and t.msgidcode <> 420 and t.status <> 9 " & _
                           " order by t.BusinessDate,t.auditSrno "

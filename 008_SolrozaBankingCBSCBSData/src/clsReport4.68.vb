@@ -143,7 +143,7 @@ Partial Public Class clsReport4 : Inherits clsCommon
                    & " Between '" & GetDateStringForSQL(mFTrndate, False) & "' " _
                    & " and '" & GetDateStringForSQL(mTTrndate, False) & "' " _
                    & " And C.AutoNo Between " & mFRecNo & " and " & mTRecNo & " " & mstr & " Order by ct.AutoNo, C.AutoNo"
-                ElseIf DBType = DataBaseTypeEnum.MSSQL Then
+                ElseIf DBType = DataBaseTypeEnum.SQLSERVER Then
                     ' A varchar cast without a length defaults to 30 characters on SQL Server,
                     ' which is enough for the card number text.
                     mSQL = " Select ct.AutoNo as HAuto,ct.FileName,'' as Name,t.auto,t.RetrievalRefNO," _

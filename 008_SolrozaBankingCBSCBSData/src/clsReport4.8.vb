@@ -6,7 +6,7 @@ Imports CrystalDecisions.Shared
 Imports System.Data.OleDb
 Imports System.Data.SqlClient
 Imports System.Data.OracleClient
-Imports iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports System.Linq
 Imports Solroza.Banking.CBS.Enums
 Partial Public Class clsReport4

@@ -104,7 +104,7 @@ Partial Public Class clsReport4
             ' When the report definition cannot be loaded, dt stays empty, so the method sets
             ' blndata to False and returns Nothing.
             If clsBal.GetReport(13632, CBSEnums.EnumClass.RptFileTypeEnum.PDFFile, True) Then
-                If DBType = CBSEnums.EnumClass.DataBaseTypeEnum.Type_Oracle Then
+                If DBType = CBSEnums.EnumClass.DataBaseTypeEnum.ORACLE Then
 
                     ' The table name comes from the clock, and any existing table of that name is
                     ' dropped before it is created.

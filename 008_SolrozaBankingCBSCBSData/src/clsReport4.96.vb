@@ -72,7 +72,7 @@ Partial Public Class clsReport4
                         ' rownum < 2 takes a single matching row per account. nvl turns "no
                         ' transaction in range" into 0.
                         SQL = " select a.*,nvl((select amount from " & trnamounttabele & " where acno= a.acno and rownum < 2),0) FirstTrnamount from " & AccountOpenTable & " a order by acno "
-                    Case DataBaseTypeEnum.MSSQL
+                    Case DataBaseTypeEnum.SQLSERVER
 
                         ' The # prefix makes this a SQL Server temporary table. The second
                         ' argument of DropTableExist and ExecuteQuery is True on the Oracle

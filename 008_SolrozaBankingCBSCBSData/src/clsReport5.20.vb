@@ -53,7 +53,7 @@ Partial Public Class clsReport5
             ' produces the whole report. selectedUserList, pInclueOtherBr and mOnlyATMVoucher are
             ' not passed to it. The Finally block still runs on this GoTo exit, but mTempTable is
             ' still empty here, so nothing is dropped.
-            If DBType = DataBaseTypeEnum.SqlClient Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 Dim DB As New DataCommon
                 mEnableJoin = DB.ExecuteByStoredProcedure(StoredProcedureType.MonthlyReportSP)
                 DB = Nothing
@@ -78,7 +78,7 @@ Partial Public Class clsReport5
             If mMonthly = False Then
                 mStrSelTempTable = "dailytransactions"
             Else
-                If DBType = DataBaseTypeEnum.OracleClient Then
+                If DBType = DataBaseTypeEnum.ORACLE Then
                     ' The name is built from the 12-hour "hhmmss" time, a random number from 0 to
                     ' 999 and the terminal id. For example, 02:15:30, 417 and terminal 5 give
                     ' TmpTrn0215304175. Any leftover table with the same name is dropped first,
@@ -208,7 +208,7 @@ Partial Public Class clsReport5
                             mTempStrMain.Append(" and a.TransactionCode = " & mBranchCode)
                         End If
                     End If
-                    If DBType = DataBaseTypeEnum.OracleClient Then
+                    If DBType = DataBaseTypeEnum.ORACLE Then
                         ExecuteQuery(mTempStrMain.ToString, True, 180)
                     Else
                         ExecuteQuery(mTempStrMain.ToString, False, 180)
@@ -359,13 +359,13 @@ Partial Public Class clsReport5
                 ' sorts by currency, branch and record number, and any other value adds no ORDER
                 ' BY. The Oracle branch uses the unqualified select-list names.
                 If mAccountwise = 1 Then
-                    If DBType = DataBaseTypeEnum.OracleClient Then
+                    If DBType = DataBaseTypeEnum.ORACLE Then
                         mStrQuery.Append(" order BY currencycode,basetype,atype,transactionCode, acn")
                     Else
                         mStrQuery.Append(" order BY a.currencycode,p.basetype,a.actype,a.transactionCode, a.acno")
                     End If
                 ElseIf mAccountwise = 2 Then
-                    If DBType = DataBaseTypeEnum.OracleClient Then
+                    If DBType = DataBaseTypeEnum.ORACLE Then
                         mStrQuery.Append(" order BY currencycode,transactionCode, AutoNo")
                     Else
                         mStrQuery.Append(" order BY a.currencycode,a.transactionCode, AutoNo")
@@ -378,7 +378,7 @@ Partial Public Class clsReport5
                     mStrQuery = mStrQuery.Replace("order BY", "order BY crdr desc,")
                 End If
                 AddToLog("GetScroll", mStrQuery.ToString)
-                If DBType = DataBaseTypeEnum.OracleClient Then
+                If DBType = DataBaseTypeEnum.ORACLE Then
                     rsData = OpenDataTable(mStrQuery.ToString, "", True)
                 Else
                     rsData = OpenDataTable(mStrQuery.ToString, "", False)
@@ -453,7 +453,7 @@ Partial Public Class clsReport5
                 If mGroupBy <> "" Then
                     mStrAccSummary.Append(" group by a.actype,p.alphacode,p.accountname,a.currencyCode  ")
                 End If
-                If DBType = DataBaseTypeEnum.OracleClient Then
+                If DBType = DataBaseTypeEnum.ORACLE Then
                     mStrAccSummary.Append(" order by currencycode,actype ")
                 Else
                     mStrAccSummary.Append(" order by a.currencycode,a.actype ")
@@ -490,7 +490,7 @@ Partial Public Class clsReport5
                     mStrAccSummary = mStrAccSummary.Replace("currencyAmount", "Amount")
                 End If
 
-                If DBType = DataBaseTypeEnum.OracleClient Then
+                If DBType = DataBaseTypeEnum.ORACLE Then
                     rsData2 = OpenDataTable(mStrAccSummary.ToString, "", True)
                 Else
                     rsData2 = OpenDataTable(mStrAccSummary.ToString, "", False)
@@ -581,7 +581,7 @@ Partial Public Class clsReport5
                 If mGroupBy <> "" Then
                     mStrAccSummary.Append(" group by t.name,a.currencyCode ")
                 End If
-                If DBType = DataBaseTypeEnum.OracleClient Then
+                If DBType = DataBaseTypeEnum.ORACLE Then
                     mStrAccSummary.Append(" order by currencycode ")
                 Else
                     mStrAccSummary.Append(" order by a.currencycode ")

@@ -49,7 +49,7 @@ Partial Public Class clsReport5
         Dim blnDayEB As Boolean = False
         Try
 
-            If DBType = EnumClass.DataBaseTypeEnum.SQL Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 dataCmd = New DataCommon
                 ' When this returns True the whole report comes from GetBankWiseClgScroll_SP, and
                 ' nothing below runs. Oracle always takes the inline SQL path.
@@ -131,7 +131,7 @@ Partial Public Class clsReport5
                     Else
                         tmpCrQry = tmpCrQry & " " & DeptStatus & " as DepartmentStatus," & DeptSelection & " as DepartmentSelection,0 as DeptCode,' ' as DeptName, "
                     End If
-                    If DBType = EnumClass.DataBaseTypeEnum.SQL Then
+                    If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                         ' "top 1" here and "rownum < 2" on Oracle keep each subquery to one value
                         ' when several branches share a city code.
                         tmpCrQry = tmpCrQry & " (select top 1 ltrim(rtrim(z.name)) + ' (' + cast(z.code as varchar) + ')' from clearingbanks z, branchmaster y where z.citycode =y.citycode and z.code = a.bankcode and y.code=a.branchcode) as cbname,a.clgbranch, (select top 1 ltrim(rtrim(z.name)) + ' (' + cast(z.code as varchar) + ')' from clearingbranches z, branchmaster y where z.citycode =y.citycode and z.code=a.clgbranch and z.bankcode=a.bankcode and y.code =a.bankcode) as cbrname, " & _

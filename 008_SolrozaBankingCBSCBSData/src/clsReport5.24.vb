@@ -187,7 +187,7 @@ Partial Public Class clsReport5
             ' Single quotes in the currency code are doubled before quoting, so ab'c becomes
             ' 'ab''c'.
             mstrCurrencyCode = "'" & Replace(pFromCurrency, "'", "''") & "'"
-            If DBType = DataBaseTypeEnum.OracleNative Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
                 ' Acno and Name are replaced by the contra leg of the same TDBatchNumber for fund
                 ' transfers and for system-generated postings to the currency's NostroGLAcNo. That
                 ' leg has crdr 3 when this row is 1, otherwise 6. Only the first matching leg is
@@ -270,7 +270,7 @@ Partial Public Class clsReport5
                 rsGLCd = OpenDataTable("select GLAccountNumber from Accounttype where code=1 and CurrencyCode = " & mstrCurrencyCode, "", True)
                 If Not IsNothing(rsGLCd) Then
                     If rsGLCd.Rows.Count > 0 Then
-                        If DBType = DataBaseTypeEnum.OracleNative Then
+                        If DBType = DataBaseTypeEnum.ORACLE Then
                             rsBalance = OpenDataTable("select NVL(Openingbalance,0) as Openingbalance,NVL(ClosingBalance,0) as ClosingBalance from balances where acno=" & Val(rsGLCd.Rows(0)("GLAccountNumber")) & " and Trndate='" & GetDateStringForSQL(Cashdate, False) & "' and branchcode=" & mBranchCode & " and rownum < 2", "", True)
                         Else
                             rsBalance = OpenDataTable("select top 1 isnull(Openingbalance,0) as Openingbalance,isnull(ClosingBalance,0) as ClosingBalance from balances where acno=" & Val(rsGLCd.Rows(0)("GLAccountNumber")) & " and Trndate='" & GetDateStringForSQL(Cashdate, False) & "' and branchcode=" & mBranchCode, "", True)
@@ -379,7 +379,7 @@ Partial Public Class clsReport5
             If mBranchCode <> HOBRANCHCODE Then
                 strSQL = strSQL & " and a.branchcode =" & mBranchCode
             End If
-            If DBType = DataBaseTypeEnum.OracleNative Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
                 ' On Oracle, acno here is the account-count alias, so customers are listed from
                 ' fewest accounts upward.
                 strSQL = strSQL & " order by  acno "

@@ -248,7 +248,7 @@ Partial Public Class clsReport5
                     ' before each transaction's date. It is null when no earlier row exists. The
                     ' MSSql query uses top 1 and the Oracle query uses rownum < 2 so the subquery
                     ' returns a single value.
-                    If DBType = DataBaseTypeEnum.MSSql Then
+                    If DBType = DataBaseTypeEnum.SQLSERVER Then
                         sbQuery.Append(" SELECT A.AUTO, A.VOUCHERNUMBER, A.BRANCHCODE, B.CUSTOMERNUMBER, " & _
                                                 " A.ACNO, B.NAME PARTY_NAME, " & _
                                                 " A.CRDR, (A.CurrencyAMOUNT)as Amount, G.NAME TRAN_TYPE, D.ALPHACODE OPERATOR, " & _

@@ -381,7 +381,7 @@ Partial Public Class clsReport5
                                 ' read that copy rather than the month-table union behind the
                                 ' view. Oracle runs the same two selects as one UNION ALL over the
                                 ' view.
-                                If DBType = EnumClass.DataBaseTypeEnum.SQL_Server Then
+                                If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                                     ' In this format MM is the month. The name therefore carries
                                     ' hour, month, second, day, month and year, and no minutes.
                                     pTempTabledep = "#tmpAbove10lakh" & Now().ToString("hhMMssddMMyyyy")
@@ -1638,7 +1638,7 @@ Partial Public Class clsReport5
             Throw LANVOVEXError(ex, "GetAboveTenLack", g_modName, True)
         Finally
             ' This block runs on every exit, including both Exit Function paths and the rethrow.
-            If DBType = EnumClass.DataBaseTypeEnum.SQL_Server Then cnClose()
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then cnClose()
             If pTempTable.Trim.Length <> 0 Then
                 DropTableExist(pTempTable, True)
             End If

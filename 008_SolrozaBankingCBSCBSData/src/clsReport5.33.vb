@@ -229,12 +229,12 @@ Optional ByVal strTmpTable As String = "", Optional ByVal iBankNature As Short =
             GetServiceTaxDaily = Nothing
             ' In this mode the temp table is changed in place before it is read. Running it twice
             ' on the same table repeats the changes.
-            If iBankNature = Enums.BankNature.Finacle Then
+            If iBankNature = Enums.EnumClass.BankNature.Finacle Then
                 ' This replaces staxpattern, which holds a staxpatterns auto value, with that
                 ' pattern's patterncode. Rows with no match keep their old value.
                 strQuery = " update " & strTmpTable & " set staxpattern = s.patterncode from " & strTmpTable & "  t,staxpatterns s where t.staxpattern=s.auto "
 
-                If DBType = Enums.DataBaseTypeEnum.PostGre Then
+                If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
                     ExecuteQuery(strQuery, True, 180)
                 Else
                     ExecuteQuery(strQuery, False, 180)
@@ -245,7 +245,7 @@ Optional ByVal strTmpTable As String = "", Optional ByVal iBankNature As Short =
                 ' order.
                 strQuery = " insert into " & strTmpTable & "  select Branchcode ,acno,trndate,null,amount,refno,rate,amount  from " & strTmpTable
 
-                If DBType = Enums.DataBaseTypeEnum.PostGre Then
+                If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
                     ExecuteQuery(strQuery, True, 180)
                 Else
                     ExecuteQuery(strQuery, False, 180)

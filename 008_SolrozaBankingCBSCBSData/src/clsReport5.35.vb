@@ -29,7 +29,7 @@ Partial Public Class clsReport5
         Try
             If ProgId = 76810L Then
                 If mRepObj.GetReport(1025, RptFileTypeEnum.excel, True) Then
-                    If DBType = DataBaseTypeEnum.OracleDataBase Then
+                    If DBType = DataBaseTypeEnum.ORACLE Then
                         ' The Oracle query wraps InvalidAcno in to_char because the UNION ALL part
                         ' supplies '' in that column, and Oracle requires matching types in each
                         ' column. Both SELECTs must keep the same column count and order.

@@ -128,7 +128,7 @@ Partial Public Class clsReport5
                 strCon1 = " and BranchCode = " & mbranchcode & "  " '-----For CA acno 2
             End If
             If ObjReport.GetReport(iCBSReportEnum.BalBookGrpSubGrp, RptFileTypeEnum.CrystalReport, True) Then
-                If DBType = DataBaseTypeEnum.ORCL Then
+                If DBType = DataBaseTypeEnum.ORACLE Then
                     ' The table name joins the time to the second, a random 0 to 999 and the
                     ' terminal id, so that concurrent runs get different names. Oracle has no #
                     ' temp tables, so a real table is created and any leftover table with that
@@ -149,7 +149,7 @@ Partial Public Class clsReport5
                     StrCon = " from ( select Acno,closingBalance as clearbalance,0 as pendingclg,0 as accumulatedint,branchcode from " &
                                 " Balances where trndate='" & GetDateStringForSQL(CDate(PDate), False) & "' " & strCon1 & " )  am , "
                 End If
-                If DBType = DataBaseTypeEnum.ORCL Then
+                If DBType = DataBaseTypeEnum.ORACLE Then
                     ' Oracle builds the work table with CREATE TABLE AS SELECT, while the other
                     ' branch uses SELECT INTO. Keep the two column lists and filters identical.
                     strQuery = " Create table " & StrTable & " as select  am.acno as acn,am.acno,a.name,ast.descr,am.clearbalance,   am.pendingclg,am.accumulatedint,at.accountname,at.alphacode,a.ledger,   at.basetype, a.actype, g.SubGroupAuto,bs.Descr as BalSubName,Bs.GroupId,  (select x.closingbalance as clearbalance from branchglpl x where x.acno =  at.glaccountnumber " & StrBr & ") as masterbal,  at.CurrencyCode  " & StrCon & "  accounts a,  accounttype at ,accountstatus ast ,GLPL G ,BalanceSheetSubGroupMst bs  Where am.Acno = a.Acno And at.Code =  a.AcType And a.Status = ast.Code  and " & GetIsNullForSQL() & "(a.status,0)<>9  and at.CurrencyCode =  a.CurrencyCode   " & StrAcno & "  " & StrCur & " and at.basetype = 1  " & StrSbr & " and BalanceSheetType  = " & pBalType & "  and (" & GetIsNullForSQL() & "(am.clearbalance, 0) + " & GetIsNullForSQL() & "(am.pendingclg, 0) + " & GetIsNullForSQL() & "(am.accumulatedint, 0)) <> 0    and G.SubGroupAuto = bs.Auto and G.Acno = am.acno " & StrSubHead & "  order by a.acno "
@@ -270,7 +270,7 @@ Partial Public Class clsReport5
                     strQuery = " insert into " & StrTable & " select b.acno,b.TrnDate,cast(b.OpeningBalance as Money) OpeningBalance,cast(b.ClosingBalance as Money) ClosingBalance,cast(a.Name as nvarchar(1000)) as Name,cast(am.WITHBALLIMIT as Money) WITHBALLIMIT,cast(am.ClearBalance as Money) ClearBalance,isnull((select min(trndate) from balances b4 where b4.Acno=b.acno and b4.Branchcode=b.Branchcode and b4.TrnDate>b.TrnDate and b4.ClosingBalance >=  am.WITHBALLIMIT),'" & GetDateStringForSQL(mworkingdate, False) & "') as TillDate  from accounts a, balances b, ACCOUNTMASTER AM where AM.ACNO =A.ACNO and am.BranchCode=a.BranchCode  and a.acno =b.acno and a.Branchcode=b.BranchCode and a.acno between " & pFAcno & " and " & PTAcno & "  and B.CLOSINGBALANCE < am.WITHBALLIMIT  and B.trndate = (select max(trndate) from balances b3 where b3.acno=b.acno and b3.Branchcode=b.Branchcode and b3.TrnDate < '" & GetDateStringForSQL(CDate(dtFDate), False) & "'                        AND b3.CLOSINGBALANCE < am.WITHBALLIMIT )  and a.branchcode=" & mbranchcode & " and isnull(a.status,0)<>9 AND a.basetype in (2,3)  and a.acno not in (select acno from " & StrTable & " group by acno)"
                     ExecuteQuery(strQuery, False, 180)
                     strQuery = "select * from " & StrTable & " order by acno"
-                ElseIf DBType = DataBaseTypeEnum.ORCL Then
+                ElseIf DBType = DataBaseTypeEnum.ORACLE Then
                     ' Here the rule is a negative closing balance, not WITHBALLIMIT, and the
                     ' listed account types are left out. crdate and crbalance come from the first
                     ' later day at zero or above, and are null if the balance never recovered. MIN

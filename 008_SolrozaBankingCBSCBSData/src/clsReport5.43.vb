@@ -91,12 +91,12 @@ Partial Public Class clsReport5
 
             ' Looks up the regional calendar date matching pFDate. Only RegionDate is read
             ' from the result, and it feeds the titles and the year labels.
-            If iNat = enumBankNature.Islamic_Afghani Or iNat = enumBankNature.Islamic_Dinar Or iNat = enumBankNature.Islamic_Rupee Then
+            If iNat = BankNatureEnum.Islamic_Afghani Or iNat = BankNatureEnum.Islamic_Dinar Or iNat = BankNatureEnum.Islamic_Rupee Then
                 sqlPre = "Select RegionDate,(Select englishDate From regiondatemst " & _
                     "where regionDate =(Select ltrim(rtrim(cast(Regionyear as char))) + '/03/31' " & _
                     "From regiondatemst where EnglishDate ='" & GetDateStringForSQL(pFDate) & "')) PreviousYear " & _
                     "From regiondatemst where EnglishDate ='" & GetDateStringForSQL(pFDate) & "'"
-            ElseIf iNat = enumBankNature.British Then
+            ElseIf iNat = BankNatureEnum.British Then
                 sqlPre = "Select RegionDate,(Select englishDate From regiondatemst " & _
                     "where regionDate =(Select ' ' + ltrim(rtrim(cast(Regionyear as char))) + '-03-31' " & _
                     "From regiondatemst where EnglishDate ='" & GetDateStringForSQL(pFDate) & "')) PreviousYear " & _
@@ -139,7 +139,7 @@ Partial Public Class clsReport5
                 ElseIf mReportOption = 2 Then
                     strRepTitle = "BALANCE SHEET (SUMMARY) As On : " & strRegionDate & "  " & CDate(pFDate)
                 Else
-                    If iNat = enumBankNature.Islamic_Afghani Then
+                    If iNat = BankNatureEnum.Islamic_Afghani Then
                         strRepTitle = " Balance Sheet As On " & strRegionDate & "   " & CDate(pFDate)
                         If DBType = EnumClass.DataBaseTypeEnum.SQLServer Then
                         Else
@@ -212,7 +212,7 @@ Partial Public Class clsReport5
                      "and c.subgroupcode = d.subgroupcode ")
 
                             tmpSQL.Append(" where BalanceSheettype in (" & IIf(pGLPL = 1, "1,2,5", "3,4") & ") ")
-                            If iNat = enumBankNature.Islamic_Afghani Then
+                            If iNat = BankNatureEnum.Islamic_Afghani Then
                                 ' For Islamic_Afghani banks the balance sheet sorts by type
                                 ' ascending and the P&L descending. For all other banks the
                                 ' order is reversed.
@@ -256,7 +256,7 @@ Partial Public Class clsReport5
                      "and c.subgroupcode = d.subgroupcode ")
 
                             tmpSQL.Append(" where BalanceSheettype in (" & IIf(pGLPL = 1, "1,2,5", "3,4") & ") ")
-                            If iNat = enumBankNature.Islamic_Afghani Then
+                            If iNat = BankNatureEnum.Islamic_Afghani Then
                                 tmpSQL.Append(" order by b.scheduleno,Balancesheettype  " & IIf(pGLPL = 1, " ", "desc") & " , a.indexid, b.indexid, c.indexid ")
                             Else
                                 tmpSQL.Append(" order by b.scheduleno,Balancesheettype  " & IIf(pGLPL = 1, "desc", " ") & " , a.indexid, b.indexid, c.indexid ")
@@ -317,7 +317,7 @@ Partial Public Class clsReport5
                         If (pConsolidated = False AndAlso pCurrencyCode <> "") Then
                             tmpSQL.Append(" inner join accounts act on f.glacno=act.acno and upper(act.currencycode)='" & Replace(pCurrencyCode.ToUpper, "'", "''") & "' ")
                         End If
-                        If iNat = enumBankNature.Islamic_Afghani Then
+                        If iNat = BankNatureEnum.Islamic_Afghani Then
                             tmpSQL.Append(" order by Balancesheettype  " & IIf(pGLPL = 1, " ", "desc") & ", aindexid, bindexid, cindexid ")
                         Else
                             tmpSQL.Append(" order by Balancesheettype " & IIf(pGLPL = 1, "desc", " ") & ", aindexid, bindexid, cindexid")
@@ -360,7 +360,7 @@ Partial Public Class clsReport5
 
                             tmpSQL.Append(" where BalanceSheettype in (" & IIf(pGLPL = 1, "1,2,5", "3,4") & ")")
 
-                            If iNat = enumBankNature.Islamic_Afghani Then
+                            If iNat = BankNatureEnum.Islamic_Afghani Then
                                 tmpSQL.Append(" order by Balancesheettype " & IIf(pGLPL = 1, " ", "desc") & ", a.indexid, b.indexid, c.indexid ")
                             Else
                                 tmpSQL.Append(" order by Balancesheettype " & IIf(pGLPL = 1, "desc", " ") & ", a.indexid, b.indexid, c.indexid")
@@ -390,7 +390,7 @@ Partial Public Class clsReport5
                      "and c.subgroupcode = d.subgroupcode ")
 
                             tmpSQL.Append(" where BalanceSheettype in (" & IIf(pGLPL = 1, "1,2,5", "3,4") & ") ")
-                            If iNat = enumBankNature.Islamic_Afghani Then
+                            If iNat = BankNatureEnum.Islamic_Afghani Then
                                 tmpSQL.Append(" order by Balancesheettype  " & IIf(pGLPL = 1, " ", "desc") & " , a.indexid, b.indexid, c.indexid ")
                             Else
                                 tmpSQL.Append(" order by Balancesheettype " & IIf(pGLPL = 1, "desc", " ") & ", a.indexid, b.indexid, c.indexid")
@@ -428,7 +428,7 @@ Partial Public Class clsReport5
                         If (pConsolidated = False AndAlso pCurrencyCode <> "") Then
                             tmpSQL.Append(" inner join accounts act on f.glacno=act.acno and upper(act.currencycode)='" & Replace(pCurrencyCode.ToUpper, "'", "''") & "' ")
                         End If
-                        If iNat = enumBankNature.Islamic_Afghani Then
+                        If iNat = BankNatureEnum.Islamic_Afghani Then
                             tmpSQL.Append(" order by Balancesheettype  " & IIf(pGLPL = 1, " ", "desc") & ", aindexid, bindexid, cindexid ")
                         Else
                             tmpSQL.Append(" order by Balancesheettype " & IIf(pGLPL = 1, "desc", " ") & ", aindexid, bindexid, cindexid")

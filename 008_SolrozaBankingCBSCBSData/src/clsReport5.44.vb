@@ -130,7 +130,7 @@ Partial Public Class clsReport5
                 Case DataBaseTypeEnum.oracle
                     DropTableExist(mJVTable, True)
                     DropTableExist(TbName, True)
-                Case DataBaseTypeEnum.SQL
+                Case DataBaseTypeEnum.SQLSERVER
                     cnClose()
             End Select
         End Try

@@ -34,7 +34,7 @@ Partial Public Class clsReport5
 
         Try
             If mProgId = eProgramID.EVBEFENLedgerStatement Then
-                If DBType = EnumClass.DataBaseTypeEnum.DBTypeOracle Then
+                If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                     ' crdr values of 3 or less are credits and values above 3 are debits. The
                     ' opening balance is the first Balances row on or after the start date, or
                     ' Accounts.OpeningBalance when there is none. The interest rate is the
@@ -153,7 +153,7 @@ Partial Public Class clsReport5
                 ' makes this a session-local temporary table, so the SELECT at 174 has to run on
                 ' the same connection as the statement at 163.
                 tblName = "#TmpLedgerStat" & Now.ToString("hhmmss") & Int(Rnd() * 1000) & mTerminalID
-                If DBType = EnumClass.DataBaseTypeEnum.DBTypeOracle Then
+                If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                     ' The daily position covers the single day dStDate. On the working date it
                     ' reads DailyTransactions. For any other date it reads the month table that
                     ' GetTrnMonthTableName names for that date.
@@ -194,7 +194,7 @@ Partial Public Class clsReport5
                 ' 174.
                 tblEVBEFENLedgerStat = OpenDataTable(tmpStrQry, tblEVBEFENLedgerStat, "", False)
 
-                If DBType = EnumClass.DataBaseTypeEnum.DBTypeOracle Then
+                If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                     ' This is a self-join on the temporary table. Each non-borrower type in the
                     ' range (IsBorrowerType = 0) is paired with the row of its borrower type
                     ' through borroweractype. The join to a1 is inner, so a type whose borrower
@@ -296,7 +296,7 @@ Exit_Function:
                 strCondition2 = " and lr.PaymentDate is null"
             End If
 
-            If DBType = EnumClass.DataBaseTypeEnum.DBTypeOracle Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 ' On Oracle, Rate1 is the ratetype 2 row for the branch with the highest Auto, and
                 ' it becomes 0 when there is none. A null NoofAutomaticRenewal becomes 999. Detail
                 ' and PaidDetail echo the arguments as columns for the layout.

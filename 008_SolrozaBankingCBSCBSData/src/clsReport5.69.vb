@@ -53,7 +53,7 @@ Partial Public Class clsReport5
 
             Select Case DBType
 
-                Case DataBaseTypeEnum.SQL
+                Case DataBaseTypeEnum.SQLSERVER
 
                     ' On SQL Server the SMS rows are first copied into a local temporary table.
                     ' The '#' prefix limits it to the creating session, so the later SELECT must
@@ -135,7 +135,7 @@ Partial Public Class clsReport5
             End Select
 
             Select Case DBType
-                Case DataBaseTypeEnum.SQL
+                Case DataBaseTypeEnum.SQLSERVER
                     ' Unsent alerts have no SMSSentDate, so on SQL Server the sent-date range is
                     ' left out for status 3.
                     If iStatus <> 3 Then
@@ -149,7 +149,7 @@ Partial Public Class clsReport5
 
             Select Case DBType
 
-                Case DataBaseTypeEnum.SQL
+                Case DataBaseTypeEnum.SQLSERVER
 
                     strDbNameEMAIL = "#EMAIL" & Now.ToString("hhmmssff") & Int(Rnd() * 1000) & TerminalId
 
@@ -239,7 +239,7 @@ Partial Public Class clsReport5
                 stb.Append(" Union All ")
 
                 Select Case DBType
-                    Case DataBaseTypeEnum.SQL
+                    Case DataBaseTypeEnum.SQLSERVER
 
                         strDbNameFOR_STAT = "#STATEMENT" & Now.ToString("hhmmssff") & Int(Rnd() * 1000) & TerminalId
                         str2.Append("select * into " & strDbNameFOR_STAT & " from StatementByEmailHistory " & " where ")

@@ -288,7 +288,7 @@ Partial Public Class clsReport5
                  Exit Function
             ' Parameter names differ per database (p_ for Oracle, @ otherwise) and must match
             ' those of the stored procedure on each side.
-            If DBType = DataBaseTypeEnum.oracleClient Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
                 objcommand = New OracleCommand
                 objcommand.Parameters.Add("p_TrnDate", OracleType.DateTime).Value = mTrnDate
                 objcommand.Parameters.Add("p_Parm", OracleType.VarChar).Value = IIf(pReport = 1, "A", "S")

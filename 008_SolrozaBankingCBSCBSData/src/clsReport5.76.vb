@@ -243,7 +243,7 @@ Partial Public Class clsReport5
                         ' The statement is given 180 seconds.
                         ExecuteQuery(mstrsql, False, 180)
 
-                    Case DataBaseTypeEnum.MSSQL
+                    Case DataBaseTypeEnum.SQLSERVER
 
 
                         ' Here the name has no leading "#". The same time, random and terminal
@@ -366,7 +366,7 @@ Partial Public Class clsReport5
             ' This runs on every exit, including the empty-result return. The MSSQL case drops
             ' the temp table and the ORACLE case closes the connection.
             Select Case DBType
-                Case DataBaseTypeEnum.MSSQL
+                Case DataBaseTypeEnum.SQLSERVER
                     DropTableExist(mstrtmpTable, True)
                 Case DataBaseTypeEnum.ORACLE
                     cnClose()

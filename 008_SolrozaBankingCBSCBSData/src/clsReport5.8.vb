@@ -138,7 +138,7 @@ Partial Public Class clsReport5
                     ' Both branches sort by scheme alpha code, then branch, then account number,
                     ' matching the scheme and branch grouping of the report. PostgreSQL is given
                     ' the column aliases instead of the qualified column.
-                    If DBType = DataBaseTypeEnum.PostgreSQL Then
+                    If DBType = DataBaseTypeEnum.ORACLE Then
                         strRepQry.Append(" order by mactype,branchcode, macno")
                     Else
                         strRepQry.Append(" order by b.AlphaCode,branchcode, macno")

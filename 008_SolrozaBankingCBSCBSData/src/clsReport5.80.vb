@@ -38,7 +38,7 @@ Partial Public Class clsReport5
                         ' table built above.
                         strQry = " create table " & strTrnUtilisedAmt & " as select m.acno,sum(m.amount) utilisedamount  from MonthlyTrnView m inner join " & strCustomerCard & " c on m.acno = c.acno and m.vouchertakenfrom = 1008 and m.crdr > 3 and m.status = 0  and m.trndate between '" + FromDate + "' and '" + ToDate + "' group by m.acno "
                         ExecuteQuery(strQry, True, 180)
-                    Case CBS.Enums.EnumClass.DataBaseTypeEnum.Sybase
+                    Case CBS.Enums.EnumClass.DataBaseTypeEnum.SQLSERVER
                         'Sybase
                         strCustomerCard = "#custcard" & Now.ToString("hhmmss") & Int(Rnd() * 1000) & TerminalId
                         strQry = " select branchcode,custno,acno,reqrecorddate into " & strCustomerCard & " from customercards where reqrecorddate between '" + FromDate + "' and '" + ToDate + "'"
@@ -100,7 +100,7 @@ Partial Public Class clsReport5
             Select Case DBType
                 Case CBS.Enums.EnumClass.DataBaseTypeEnum.Oracle
                     DropTableExist(strCustomerCard, True) : DropTableExist(strTrnUtilisedAmt, True)
-                Case CBS.Enums.EnumClass.DataBaseTypeEnum.Sybase
+                Case CBS.Enums.EnumClass.DataBaseTypeEnum.SQLSERVER
                     cnClose()
             End Select
         End Try

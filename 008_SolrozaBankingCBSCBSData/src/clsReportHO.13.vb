@@ -3,7 +3,7 @@ Option Explicit On
 Imports VB = Microsoft.VisualBasic
 
 
-Imports Solroza.Banking.CBS.CBSEnums
+Imports Solroza.Banking.CBS.Enums
 
 Imports Oracle.DataAccess.Client
 Imports LanvovexCKBarcode128.LANVOVEXBarcode

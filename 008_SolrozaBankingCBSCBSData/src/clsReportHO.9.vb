@@ -26,11 +26,11 @@ Partial Public Class ClsReportHO
 
         Try
             objControlPara = New dControlPara
-            If DBType = Enums.DataBaseTypeEnum.Oracle Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                 If mSelection <> "" Then
                     strQuery = mFldName + " IN (" + mSelection + ")"
                 End If
-            ElseIf (DBType = Enums.DataBaseTypeEnum.SQL) Then
+            ElseIf (DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER) Then
                 If mSelection <> "" Then
                     strQuery = mFldName + " IN (" + mSelection + ")"
                 End If
@@ -222,11 +222,11 @@ NextRec:
 
         Try
             objControlPara = New dControlPara
-            If DBType = Enums.DataBaseTypeEnum.Oracle Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                 If mSelection <> "" Then
                     strQuery = " AND " + mFldName + " IN (" + mSelection + ")"
                 End If
-            ElseIf (DBType = Enums.DataBaseTypeEnum.SQL) Then
+            ElseIf (DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER) Then
                 If mSelection <> "" Then
                     strQuery = " and  " + mFldName + " IN (" + mSelection + ")"
                     If fromDate > Date.MinValue AndAlso todate > Date.MinValue Then

@@ -134,7 +134,7 @@ Partial Public Class clsSociety
 
             ' SQL Server uses alias=expression and dateadd, while Oracle uses AS and add_months.
             ' Both branches must yield the same columns for template 11038.
-            If DBType = EnumClass.DataBaseTypeEnum.MSSQL Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
 
                 strQuery = strQuery & " (c.Dueinstalment-c.paidinstalment) as ODInst, " & _
                     " DueDate=dateadd(Month,((c.paidinstalment * c.InstFrequency)/ 30 ),c.Firstinstdate), " & _
@@ -298,7 +298,7 @@ Partial Public Class clsSociety
 
         Try
 
-            If DBType = EnumClass.DataBaseTypeEnum.MSSQL Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
 
                 ' Each row compares two overduehistory snapshots. The a snapshot is taken at the
                 ' latest trndate inside the period, and b at the latest trndate before the period

@@ -53,7 +53,7 @@ Partial Public Class clsSociety
 
                 If mnontd = True Then
                     'Open A/c
-                    If DBType = DataBaseTypeEnum.MSSq Then
+                    If DBType = DataBaseTypeEnum.SQLSERVER Then
                         ' Back-date balance per account. It takes the latest closing balance in
                         ' balances on or before mtrndate. If there is none, it takes an opening
                         ' balance from dailytransactions with type < 27. If that is also missing,
@@ -103,7 +103,7 @@ Partial Public Class clsSociety
 
                     tDataTable = OpenDataTable(tStrSql, "", True)
                 Else
-                    If DBType = DataBaseTypeEnum.MSSq Then
+                    If DBType = DataBaseTypeEnum.SQLSERVER Then
                         ' Deposit balance on mtrndate, net of part withdrawals. For example, with
                         ' a deposit of 10000, interest of 800, 300 paid and 50 tax, NetDeposit =
                         ' 10000 + 800 - 300 - 50 = 10450. Rows with status 9 are kept only if
@@ -179,7 +179,7 @@ Partial Public Class clsSociety
                 ' This is the same condition as the Else above. It is kept as a separate step so
                 ' that the preparation call has finished before this query runs.
                 If mnontd = False Then
-                    If DBType = DataBaseTypeEnum.MSSq Then
+                    If DBType = DataBaseTypeEnum.SQLSERVER Then
 
                         ' Product is InterestRate times NetDeposit, for example 7.5 * 10450 =
                         ' 78375. IntRateDr holds the absolute rate, while Product keeps the rate's
@@ -261,7 +261,7 @@ Partial Public Class clsSociety
                     tDataTable = OpenDataTable(tStrSql, "", True)
                 End If
             Else
-                If DBType = DataBaseTypeEnum.MSSq Then
+                If DBType = DataBaseTypeEnum.SQLSERVER Then
                     ' Today path. It ignores mnontd and always unions AccountMaster balances with
                     ' live DepositMaster rows. Union All keeps duplicate rows, unlike the DISTINCT
                     ' back-date queries. RBal is floored at zero, but Product uses the raw

@@ -19,7 +19,7 @@ Partial Public Class clsSociety
             mCurrentCulture = System.Threading.Thread.CurrentThread.CurrentUICulture
             strLangid = mCurrentCulture.TextInfo.CultureName
             mCurrentCulture = Nothing
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQL Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 mSQL = " Select p.Code, Purpose, Sum(Amount1) as Amount1, Sum(Amount2) as Amount2,  " & _
                        " Sum(Amount3) as Amount3, Sum(Amount4) as Amount4, sum(NoOfAc1) as NoOfAc1, " & _
                        " sum(NoOfAc2) as NoOfAc2, sum(NoOfAc3) as NoOfAc3, sum(NoOfAc4) as NoOfAc4 " & _
@@ -210,7 +210,7 @@ Partial Public Class clsSociety
         Dim mRepaid As New DataTable
         Dim i As Integer
         Try
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQL Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 mSQL = " select distinct a.acno as acno,a.name,b.alphacode,0 as ClosingBalance,0 as OpeningBalance,0 as RecoveryAmount, " & _
                                     "Limit=" & GetIsNullForSQL() & "((select sum(amount) from limitAccount where acno=a.acno and a.status<>9  and Sanctiondate between '" & GetDateStringForSQL(mFromDate) & "' and '" & GetDateStringForSQL(mToDate) & "'),0),  " & _
                                     " OverDrawnDp=case when b.basetype=5 then " & GetIsNullForSQL() & "(ld.overdue1,0) " & _

@@ -299,10 +299,10 @@ Partial Public Class clsSociety
                         CType(rptHO.m_Report.ReportDefinition.ReportObjects("Text6"), TextObject).Text = rsMain.Rows(0).Item("ResCity") & "" & _
                                                                                             IIf(rsMain.Rows(0).Item("ResCity") & "" <> "" And rsMain.Rows(0).Item("ResPIN") & "" <> "", "-", "") & _
                                                                                             rsMain.Rows(0).Item("ResPIN") & ""
-                        CType(rptHO.m_Report.ReportDefinition.ReportObjects("txtSector"), TextObject).Text = GetStatisticDescr(rsMain.Rows(0).Item("PrioritySector"), dsStatistics(spStatictics.spSector))
-                        CType(rptHO.m_Report.ReportDefinition.ReportObjects("txtSubSect"), TextObject).Text = GetStatisticDescr(rsMain.Rows(0).Item("SubSector"), dsStatistics(spStatictics.SubSector))
-                        CType(rptHO.m_Report.ReportDefinition.ReportObjects("txtPurpose"), TextObject).Text = GetStatisticDescr(rsMain.Rows(0).Item("Purpose"), dsStatistics(spStatictics.spPurpose))
-                        CType(rptHO.m_Report.ReportDefinition.ReportObjects("txtsubPurp"), TextObject).Text = GetStatisticDescr(rsMain.Rows(0).Item("SubPurpose"), dsStatistics(spStatictics.SubPurpose))
+                        CType(rptHO.m_Report.ReportDefinition.ReportObjects("txtSector"), TextObject).Text = GetStatisticDescr(rsMain.Rows(0).Item("PrioritySector"), dsStatistics(iEnumClass.spStatictics.spSector))
+                        CType(rptHO.m_Report.ReportDefinition.ReportObjects("txtSubSect"), TextObject).Text = GetStatisticDescr(rsMain.Rows(0).Item("SubSector"), dsStatistics(iEnumClass.spStatictics.SubSector))
+                        CType(rptHO.m_Report.ReportDefinition.ReportObjects("txtPurpose"), TextObject).Text = GetStatisticDescr(rsMain.Rows(0).Item("Purpose"), dsStatistics(iEnumClass.spStatictics.Purpose))
+                        CType(rptHO.m_Report.ReportDefinition.ReportObjects("txtsubPurp"), TextObject).Text = GetStatisticDescr(rsMain.Rows(0).Item("SubPurpose"), dsStatistics(iEnumClass.spStatictics.SubPurpose))
                     Else
                         CType(rptHO.m_Report.ReportDefinition.ReportObjects("txtSocAcNo"), TextObject).Text = ""
                         CType(rptHO.m_Report.ReportDefinition.ReportObjects("Text3"), TextObject).Text = "N/A"

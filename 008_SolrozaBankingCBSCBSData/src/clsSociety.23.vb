@@ -4,7 +4,7 @@ Option Explicit On
 Imports System.Data.OracleClient
 Imports System.Web
 Imports System.Web.UI.WebControls
-Imports iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 
 Partial Public Class clsSociety
     Inherits clsCommon

@@ -200,7 +200,7 @@ Partial Public Class clsSociety
             ' There are two query texts because the SQL branch uses the "alias = case ..." form.
             ' The Oracle branch needs "case ... as alias" and writes nvl directly. If DBType is
             ' neither, mQuery stays empty.
-            If DBType = DatabaseTypeEnum.SQL Then
+            If DBType = DatabaseTypeEnum.SQLSERVER Then
                 ' The cramt and dramt rule is that crdr below 4 counts as a credit and above 3 as
                 ' a debit. For integer codes each row lands in exactly one column.
                 mQuery = "select trndate ,mt.acno as acno,type,crdr,(am.openingbalance) as openingbalance,am.name,cramt = case when crdr <4 then amount else 0 end, dramt = case when crdr >3 then amount else 0 end,particulars,(amount) as Amount from " & mTableName & " mt, Accounts am where " & GetIsNullForSQL() & "(mt.status,0)=0 and mt.type<26 and mt.authorised=1 and mt.acno = am.acno and trndate >='" & GetDateStringForSQL(mFromDate, False) & "' and trndate <= '" & GetDateStringForSQL(mToDate, False) & "' and mt.acno in(" & mAcnoList & ") order by trndate,acno"

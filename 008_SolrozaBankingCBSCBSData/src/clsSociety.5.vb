@@ -1,7 +1,7 @@
 Imports CrystalDecisions.CrystalReports
 Imports CrystalDecisions.Shared
 Imports System.Data.OracleClient
-Imports iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports Solroza.Banking
 Imports Solroza.Banking.CBS.Enums.EnumClass
 Imports Functions

@@ -77,7 +77,7 @@ Partial Public Class clsSociety
         mDataTable = New DataTable
         Dim objds As New dLoanDetails
         Try
-            If DBType = DataBaseTypeEnum.POSTGRESQL Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 mStrSql = "Select ac.acno, ac.name, at.accountname, at.alphacode,b.clearbalance as opbal, " & _
                   "a.dueinstalment, a.instfrequency, a.numberofinst, " & _
                   " limit = (" & GetIsNullForSQL() & "(a.dueprinciple,0) + " & GetIsNullForSQL() & "(a.dueinterest,0) + " & GetIsNullForSQL() & "(a.duecharges,0)) - " & _

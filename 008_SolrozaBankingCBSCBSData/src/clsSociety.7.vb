@@ -43,7 +43,7 @@ Partial Public Class clsSociety
         ' the CREATE or SELECT INTO that follows, because both fail when the name is already
         ' taken.
         DeleteDummyTable(sTableName)
-        If DBType = EnumClass.DataBaseTypeEnum.Microsoft_SQL_Server Then
+        If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
             ' On SQL Server, SELECT ... INTO creates and fills the temporary table in one
             ' statement, so it fails if the table already exists. Each row is one account.
             ' basetype 5 rows take their amounts and dates from loandetails. Other rows take

@@ -256,7 +256,7 @@ Partial Public Class clsSociety
                     ' scheme with deposits from only one sex still appears. The other sex's
                     ' columns come back null. "=*" is SQL Server's legacy outer-join syntax, which
                     ' is why Oracle needs its own text below.
-                    If DBType = EnumClass.DataBaseTypeEnum.SQL_Server Then
+                    If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                         StrSQL = " Select AccountName,M.MAC,M.Mdeposit,F.FAC,F.FDeposit " & _
                                 " From AccountType A, " & _
                                 " (Select Sum(DepositAmount) as FDeposit,Count(D.AcNo) as FAC,D.Scheme from Accounts A ,DepositMaster D,Customer C  " & _
@@ -266,7 +266,7 @@ Partial Public Class clsSociety
                                 "   where A.Acno = D.Acno and A.CustomerNumber = C.Code and  " & GetIsNullForSQL() & "(D.Status,0) <> 9 and depositdate between '" & GetDateStringForSQL(mFromDate, False) & "' and '" & GetDateStringForSQL(mToDate, False) & "' " & _
                                 "and C.Sex = 'M' Group by D.Scheme) M  " & _
                                 " Where M.Scheme =* A.Code and F.Scheme =* A.Code and A.BaseType in (6) "
-                    ElseIf DBType = EnumClass.DataBaseTypeEnum.Oracle_Server Then
+                    ElseIf DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                         StrSQL = "  Select AccountName,M.MAC,M.Mdeposit,F.FAC,F.FDeposit  "
                         StrSQL = StrSQL & " From AccountType A,  "
                         StrSQL = StrSQL & " (Select Sum(DepositAmount) as FDeposit,Count(D.AcNo) as FAC,D.Scheme from Accounts A ,DepositMaster D,Customer C   "
@@ -286,7 +286,7 @@ Partial Public Class clsSociety
                     End If
 
                 Else
-                    If DBType = EnumClass.DataBaseTypeEnum.SQL_Server Then
+                    If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
 
                         StrSQL = " Select Name as AccountName,M.MAC,M.Mdeposit,F.FAC,F.FDeposit " & _
                                   " From Customer A, " & _
@@ -301,7 +301,7 @@ Partial Public Class clsSociety
                                     "and  " & GetIsNullForSQL() & "(D.Status,0) <> 9 and depositdate between '" & GetDateStringForSQL(mFromDate, False) & "' and '" & GetDateStringForSQL(mToDate, False) & "' " & _
                                      "and C.Sex = 'M' Group by D.CustomerNumber) M  " & _
                                     " Where M.CustNo =* A.Code and F.CustNo =* A.Code and A.BaseType in (6) "
-                    ElseIf DBType = EnumClass.DataBaseTypeEnum.Oracle_Server Then
+                    ElseIf DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
 
                         StrSQL = "  Select Name as AccountName,M.MAC,M.Mdeposit,F.FAC,F.FDeposit  "
                         StrSQL = StrSQL & " From Customer A,  "

@@ -139,13 +139,13 @@ Private Sub AddToLog(ByVal pFunctionName As String, ByVal pQuery As String)
         Dim mSql As String
         ' The UI culture name picks which language the purpose descriptions come back in.
         Dim StrLang As String = ci.TextInfo.CultureName
-        If DBType = Solroza.Banking.CBS.Enums.EnumClass.DataBaseTypeEnum.CBSSqlClient Then
+        If DBType = Solroza.Banking.CBS.Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
             ' The LEFT OUTER JOIN keeps accounts that have no matching purpose row. SQL Server's +
             ' then gives a NULL Descr for those accounts.
             mSql = "Select m.acno, rtrim(Purpose.descr) + ' (' + cast(m.acno as varchar(13)) + ' )'  as Descr " & _
                     " from Accounts M, AccountType T, Accountcodes ac LEFT OUTER JOIN " & GetSubQueryForLang("Purpose", StrLang) & " ON ac.purpose = Purpose.code " & _
                           " where (M.AcType = T.Code And m.acno = ac.acno) and M.CustomerNUmber = " & mCustNo
-        ElseIf DBType = Solroza.Banking.CBS.Enums.EnumClass.DataBaseTypeEnum.CBSODP Then
+        ElseIf DBType = Solroza.Banking.CBS.Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
             ' This database type joins strings with || instead of +. Any other DBType leaves mSql
             ' unset.
             mSql = "Select m.acno, rtrim(Purpose.descr) || ' (' || cast(m.acno as varchar(13)) || ' )'  as Descr " & _

@@ -5,7 +5,7 @@ Imports System.Data.OleDb
 Imports CrystalDecisions.CrystalReports.Engine
 Imports CrystalDecisions.Shared
 Imports System.Data.OracleClient
-Imports iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 Partial Public Class clsSociety
     Inherits clsCommon
 

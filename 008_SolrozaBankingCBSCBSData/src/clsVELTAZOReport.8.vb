@@ -16,7 +16,7 @@ Partial Public Class clsVELTAZOReport
 
         Dim strSQL As String
         Try
-            If DBType = Enums.DataBaseTypeEnum.ORACLE Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
                 ' Covers the financial year from 1 April of the year before mForDate to 31 March
                 ' of mForDate's year, whatever the month of mForDate. For example, 15-May-2024 and
                 ' 10-Feb-2024 both give 01-Apr-2023 to 31-Mar-2024. Both ends are inclusive.
@@ -102,7 +102,7 @@ Partial Public Class clsVELTAZOReport
             End If
             Dim mRepObj As clsCallReport
             mRepObj = New clsCallReport
-            If mRepObj.GetReport(11078, Enums.RptFileTypeEnum.RPT_RPT, True) = True Then
+            If mRepObj.GetReport(11078, Enums.EnumClass.RptFileTypeEnum.RPT_RPT, True) = True Then
                 ' The report's table fields are bound by the column names of dtBalance, so
                 ' renaming a column here also needs the report changed.
                 mRepObj.m_Report.Database.Tables(0).SetDataSource(dtBalance)
@@ -131,7 +131,7 @@ Partial Public Class clsVELTAZOReport
         Try
             Dim mRepObj As New clsCallReport
             Dim dt As New DataTable
-            If DBType = Enums.DataBaseTypeEnum.ORACLE Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
                 If mLoanAdvance = True Then
                     ' Each of the three UNION ALL parts fills only its own count and balance pair
                     ' and puts zeros in the others. The outer SUM then merges the parts into one
@@ -239,7 +239,7 @@ Partial Public Class clsVELTAZOReport
 
             ' Report 11083 is shared by the loan and deposit modes. Only the title and the visible
             ' footer differ between them.
-            If mRepObj.GetReport(11083, Enums.RptFileTypeEnum.RPT_CRYSTAL, True) = True Then
+            If mRepObj.GetReport(11083, Enums.EnumClass.RptFileTypeEnum.RPT_CRYSTAL, True) = True Then
                 mRepObj.m_Report.Database.Tables(0).SetDataSource(dt)
 
                 CType(mRepObj.m_Report.ReportDefinition.ReportObjects("txtBank"), TextObject).Text = gStrRepHeader

@@ -1,4 +1,4 @@
-Imports iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports System.Text
 
 ''' <summary>

@@ -239,7 +239,7 @@ Partial Public Class dALM
                                 " a.DueDate As DueDate, a.InterestRate As InterestRate from obc a,billsControl b " & _
                                 " Where a.Type = b.Code And a.isReceived = 0 And a.isRealised = 0 And a.ispurchased <> 0 " & _
                                 " and a.isdiscounted <> 0 order by type,o_number "
-            ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.MSSQL Then
+            ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 strSelect = " Select b.CallingCode as CharCode,a.Type,a.occno as o_Number,a.Year,occamount as Amount, " & _
                               " a.purchaseamount as PurDiscAmt,a.PurchaseDate+a.Days as DueDate, a.Rate as InterestRate " & _
                               " into " & strPrimaryTable & " from occ a, billsControl b where a.type = b.code and a.Received = 0 and a.Realised = 0 " & _

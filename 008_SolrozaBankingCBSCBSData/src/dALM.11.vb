@@ -143,20 +143,20 @@ Partial Public Class dALM
         Try
             GetDataUpdateALMRepMast = False
             strQuery = dbHelper.GetSelectQuery("almrepmaster")
-            If intDataUpdate = DataUpdateEnum.DataUpdate_Update Then
+            If intDataUpdate = DataUpdateEnum.Update Then
                 strQuery = strQuery & " where almrepno = " & lngALMRepMasterNo
             End If
             ' For an insert, the query has no filter and only supplies the table layout for the
             ' new row.
             dt = OpenDataTable(strQuery, "almrepmaster", True)
-            If (intDataUpdate = DataUpdateEnum.DataUpdate_Update) AndAlso (dt.Rows.Count <= 0) Then
+            If (intDataUpdate = DataUpdateEnum.Update) AndAlso (dt.Rows.Count <= 0) Then
                 strError = " No Record Found "
                 GetDataUpdateALMRepMast = False
                 Exit Function
             End If
 
             With dt
-                If intDataUpdate = DataUpdateEnum.DataUpdate_Insert Then
+                If intDataUpdate = DataUpdateEnum.Insert Then
                     Row = dt.NewRow()
                     dt.Rows.Add(Row)
                     ' The report number is taken as the current maximum plus 1 at the moment the
@@ -172,9 +172,9 @@ Partial Public Class dALM
             End With
             If UpdateDataTable(dt, True) = False Then
                 Select Case intDataUpdate
-                    Case DataUpdateEnum.DataUpdate_Insert
+                    Case DataUpdateEnum.Insert
                         strError = " Record Not Inserted "
-                    Case DataUpdateEnum.DataUpdate_Update
+                    Case DataUpdateEnum.Update
                         strError = " Record Not Updated "
                 End Select
             End If

@@ -243,7 +243,7 @@ Partial Public Class dALM
         Dim strSQL As String
         Try
             dtMain = New DataTable
-            If DBType = EnumClass.DataBaseTypeEnum.ORADB Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
 
                 ' Oracle has no TOP, so the sort is done in the inline view and RowNum < 2 keeps
                 ' its first row, the latest trndate.

@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 
 Imports Solroza.Banking.CBS.Utility
-Imports iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 
 Partial Public Class dALM
     Inherits DataCommon

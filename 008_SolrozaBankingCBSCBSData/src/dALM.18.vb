@@ -1,5 +1,5 @@
 Imports System.Data.OleDb
-Imports iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 
 
 #Region "ALM"

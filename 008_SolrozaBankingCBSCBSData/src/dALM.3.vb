@@ -27,7 +27,7 @@ Partial Public Class dALM
                 If Val(ArrRow(Counter)) <> 0 Then
                     Select Case Counter
                         Case 0
-                            If DBType = DataBaseTypeEnum.DBTypeOracle Then
+                            If DBType = DataBaseTypeEnum.ORACLE Then
                                 ' A month limit is converted at 30 days, so 3M compares against
                                 ' 90.
                                 RowCondition(Counter) = "(to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "') - MaturityDate) < " & IIf(ArrPeriod(Counter) = 0, ArrRow(Counter), Val(ArrRow(Counter)) * 30)
@@ -38,7 +38,7 @@ Partial Public Class dALM
 
                         Case 1 To 10
 
-                            If DBType = DataBaseTypeEnum.DBTypeOracle Then
+                            If DBType = DataBaseTypeEnum.ORACLE Then
                                 RowCondition(Counter) = "(to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "') - MaturityDate) >= " & IIf(ArrPeriod(Counter - 1) = 0, ArrRow(Counter - 1), Val(ArrRow(Counter - 1)) * 30)
                             Else
                                 RowCondition(Counter) = "DateDiff(dd,'" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "',MaturityDate) >= " & IIf(ArrPeriod(Counter - 1) = 0, ArrRow(Counter - 1), Val(ArrRow(Counter - 1)) * 30)
@@ -47,7 +47,7 @@ Partial Public Class dALM
                             RowHead(Counter) = ArrRow(Counter - 1) + 1 & IIf(ArrPeriod(Counter - 1) = 0, "D", "M")
 
                             If Val(ArrRow(Counter)) <> 0 Then
-                                If DBType = DataBaseTypeEnum.DBTypeOracle Then
+                                If DBType = DataBaseTypeEnum.ORACLE Then
                                     RowCondition(Counter) = RowCondition(Counter) & " and (to_date('" & _
                                                             WorkingDate.ToString(SQLDATEFORMAT(False)) & "') - MaturityDate) < " & IIf(ArrPeriod(Counter) = 0, ArrRow(Counter), Val(ArrRow(Counter)) * 30)
                                 Else
@@ -57,7 +57,7 @@ Partial Public Class dALM
                                 RowHead(Counter) = RowHead(Counter) & " To " & ArrRow(Counter) & IIf(ArrPeriod(Counter) = 0, "D", "M")
                             End If
                             If Val(ArrRow(Counter + 1)) = 0 Then
-                                If DBType = DataBaseTypeEnum.DBTypeOracle Then
+                                If DBType = DataBaseTypeEnum.ORACLE Then
                                     RowCondition(Counter + 1) = "(to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "') - MaturityDate) >= " & IIf(ArrPeriod(Counter) = 0, ArrRow(Counter), Val(ArrRow(Counter)) * 30)
                                 Else
                                     RowCondition(Counter + 1) = "DateDiff(dd,'" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "',MaturityDate) >= " & IIf(ArrPeriod(Counter) = 0, ArrRow(Counter), Val(ArrRow(Counter)) * 30)
@@ -73,7 +73,7 @@ Partial Public Class dALM
                         ' Reached when the twelfth limit is nonzero; writes both the twelfth band
                         ' and the open-ended band at index 12.
                         Case 11
-                            If DBType = DataBaseTypeEnum.DBTypeOracle Then
+                            If DBType = DataBaseTypeEnum.ORACLE Then
                                 RowCondition(Counter) = "(to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "') - MaturityDate) >= " & IIf(ArrPeriod(Counter) = 0, ArrRow(Counter - 1), Val(ArrRow(Counter - 1)) * 30) & _
                                                         " and (to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "') - MaturityDate) < " & IIf(ArrPeriod(Counter) = 0, ArrRow(Counter), Val(ArrRow(Counter)) * 30)
                             Else
@@ -83,7 +83,7 @@ Partial Public Class dALM
 
                             RowHead(Counter) = ArrRow(Counter - 1) & IIf(ArrPeriod(Counter - 1) = 0, "D", "M") & " To " & ArrRow(Counter) & IIf(ArrPeriod(Counter) = 0, "D", "M")
 
-                            If DBType = DataBaseTypeEnum.DBTypeOracle Then
+                            If DBType = DataBaseTypeEnum.ORACLE Then
                                 RowCondition(Counter + 1) = "(to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "') - MaturityDate) >= " & IIf(ArrPeriod(Counter) = 0, ArrRow(Counter), Val(ArrRow(Counter)) * 30)
                             Else
                                 RowCondition(Counter + 1) = "DateDiff(dd,'" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "',MaturityDate) >= " & IIf(ArrPeriod(Counter) = 0, ArrRow(Counter), Val(ArrRow(Counter)) * 30)

@@ -1,4 +1,4 @@
-Imports iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports System.Data
 Imports System.Data.OracleClient
 Imports System.Data.SqlClient

@@ -231,7 +231,7 @@ Partial Public Class dALM
                             End If
 
 
-                        ElseIf DBType = DataBaseTypeEnum.SQL Then
+                        ElseIf DBType = DataBaseTypeEnum.SQLSERVER Then
                             If intIndividual = 1 Then
 
                                 If intMonth <> 0 Then

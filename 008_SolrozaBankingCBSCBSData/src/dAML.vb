@@ -61,7 +61,7 @@ Partial Public Class dAML
 
             ' The ORDER BY follows a UNION ALL, so Oracle gets the output column names without the
             ' table alias.
-            If DBType = EnumClass.DataBaseTypeEnum.OracleDB Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 sSql = sSql & "  order by currencycode,acno "
             Else
                 sSql = sSql & "  order by a.currencycode,a.acno "
@@ -302,7 +302,7 @@ Partial Public Class dAML
             ' Rnd returns a value in [0, 1), so the suffix runs from 0 to 99. On SQL Server the
             ' leading # makes this a temporary table local to the connection.
             lsTransType = lsTransType & Int(Rnd(100) * 100)
-            If DBType = EnumClass.DataBaseTypeEnum.OracleDB Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 ' This copies every leg (actype > 2, type < 26) of each scroll, matched by
                 ' scrollid and trndate, in which one of the customer's accounts had a transfer leg
                 ' (crdr 3 or 6). The counterpart legs of those transfers therefore come along.
@@ -337,7 +337,7 @@ Partial Public Class dAML
             ' outputs are left unassigned.
             lirectrans = ExecuteQuery(sSql, False, 300)
             If lirectrans > 0 Then
-                If DBType = EnumClass.DataBaseTypeEnum.OracleDB Then
+                If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                     ' These are non-customer accounts debited by transfer (crdr 6) in scrolls that
                     ' contain a transfer credit, per currency. A group is kept when its summed
                     ' amount reaches 10% of m1.totamt summed over the same joined rows. For
@@ -384,7 +384,7 @@ Partial Public Class dAML
                 End If
                 poutdtDrTrfInfo = Me.OpenDataTable(sSql, "DrTransferForCr", False)
 
-                If DBType = EnumClass.DataBaseTypeEnum.OracleDB Then
+                If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                     ' These are accounts in scrolls that contain a transfer debit, measured
                     ' against the customer's transfer debits (m1.crdr = 6). This query has no crdr
                     ' filter on the copied legs and no customer exclusion, so every leg of those

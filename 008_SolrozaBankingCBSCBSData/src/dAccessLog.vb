@@ -31,7 +31,7 @@ Protected Const gModuleName As String = "Solroza.Banking.CBS.CBSData.dAccessLog"
             Try
                 sSQL = "SELECT " & dbHelper.GetFieldNames("AccessLog") & " FROM " & TableName
 
-                If DBType = EnumClass.DataBaseTypeEnum.dbOracle Then
+                If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                     For Each dr In dt.Rows
                         If dr.RowState = DataRowState.Added Then
                             dr("Auto") = GetNextSequenceValue("SEQ_" & TableName)
@@ -142,7 +142,7 @@ Protected Const gModuleName As String = "Solroza.Banking.CBS.CBSData.dAccessLog"
                     Return False
                 End Try
 
-                If DBType = EnumClass.DataBaseTypeEnum.dbOracle Then
+                If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                     LogAuto = GetNextSequenceValue("SEQ_SQLQUERYLOG")
                     MySql.Length = 0
                     MySql.Append("Insert Into SQLQueryLog (Auto,TableName,Query,WorkingDate,Entrytime,OpratorOne,OpratorTwo,EntryNode,ClientIP,MacAuto,AppServerName,RowsAffected,QueryType) Values (" & LogAuto & ",'','" & pSelectQuery.Trim.Replace("'", "''") & "','" & GetDateStringForSQL(pWorkingdate, False) & "',  to_date('" & GetDateStringForSQL(Now, False) & " " & TimeOfDay.ToString("HH:mm:ss") & "', 'DD-MON-YYYY HH24:MI:SS')," & pOpr1 & "," & pOpr2 & "," & pEntryNode & ",'" & pClientIP.Replace("'", "''") & "',  " & pMacAuto & ",'" & pAppServerName.Replace("'", "''") & "'," & pRows & "," & CInt(pQueryType) & ")")
@@ -194,7 +194,7 @@ Protected Const gModuleName As String = "Solroza.Banking.CBS.CBSData.dAccessLog"
                     Return False
                 End Try
 
-                If DBType = EnumClass.DataBaseTypeEnum.dbOracle Then
+                If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                     LogAuto = GetNextSequenceValue("SEQ_SQLQUERYLOG")
                     MySql.Length = 0
                     MySql.Append("Insert Into SQLQueryLog (Auto,TableName,Query,WorkingDate,Entrytime,OpratorOne,OpratorTwo,EntryNode,ClientIP,MacAuto,AppServerName,RowsAffected,QueryType) Values (" & LogAuto & ",'" & pTableName.Trim & "','" & RunSql.Trim.Replace("'", "''") & "','" & GetDateStringForSQL(pWorkingdate, False) & "', '" & GetDateStringForSQL(Now, False) & "'," & pOpr1 & "," & pOpr2 & "," & pEntryNode & ",'" & pClientIP.Replace("'", "''") & "',  " & pMacAuto & ",'" & pAppServerName.Replace("'", "''") & "'," & pRows & "," & CInt(pQueryType) & ")")
@@ -243,7 +243,7 @@ Protected Const gModuleName As String = "Solroza.Banking.CBS.CBSData.dAccessLog"
             MySql.Append("Select Auto,AcNo,InterestInd7,PenalInterestInd7,DrInterestApplDate,WorkingDate,Entrytime,Opr,EntryNode,ClientIP,MacAuto,AppServerName  From SilentInterestWaiveHistory where 1=2")
             dt = OpenDataTable(MySql.ToString(), "SilentInterestWaiveHistory", True)
             dr = dt.NewRow
-            If DBType = EnumClass.DataBaseTypeEnum.dbOracle Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 dr("Auto") = GetNextSequenceValue("SEQ_SilentInterestWaiveHistory")
             End If
             dr("AcNo") = pAcNo

@@ -75,14 +75,14 @@ Public Class dAccountTypeBR : Inherits DataCommon
             strShanAttachCondition = String.Empty
             If customerBaseType > 0 Then
                 Select Case DBType
-                    Case DataBaseTypeEnum.SqlClient
+                    Case DataBaseTypeEnum.SQLSERVER
                         ' AllowedCustomerType holds one flag character per customer base type. The
                         ' character at position customerBaseType must be 1. Example: with '0110',
                         ' base type 2 passes and base type 1 is dropped. Here a null
                         ' AllowedCustomerType drops the row, because the substring of null is
                         ' null.
                         strShanAttachCondition &= " and substring(AllowedCustomerType," & customerBaseType & ",1)=1 "
-                    Case DataBaseTypeEnum.OracleClient
+                    Case DataBaseTypeEnum.ORACLE
                         strShanAttachCondition &= " and substr(AllowedCustomerType," & customerBaseType & ",1)=1 "
                 End Select
             End If
@@ -158,11 +158,11 @@ Public Class dAccountTypeBR : Inherits DataCommon
 
             If customerBaseType > 0 Then
                 Select Case DBType
-                    Case DataBaseTypeEnum.SqlClient
+                    Case DataBaseTypeEnum.SQLSERVER
                         ' Unlike the first overload, a null AllowedCustomerType lets the type
                         ' through for every customer base type.
                         strShanAttachCondition &= " and (AllowedCustomerType is null or substring(AllowedCustomerType," & customerBaseType & ",1)=1) "
-                    Case DataBaseTypeEnum.OracleClient
+                    Case DataBaseTypeEnum.ORACLE
                         strShanAttachCondition &= " and (AllowedCustomerType is null or substr(AllowedCustomerType," & customerBaseType & ",1)=1) "
                 End Select
             End If
@@ -201,9 +201,9 @@ Public Class dAccountTypeBR : Inherits DataCommon
             strShanAttachCondition = String.Empty
             If customerBaseType > 0 Then
                 Select Case DBType
-                    Case DataBaseTypeEnum.SqlClient
+                    Case DataBaseTypeEnum.SQLSERVER
                         strShanAttachCondition &= " and (AllowedCustomerType is null or substring(AllowedCustomerType," & customerBaseType & ",1)=1) "
-                    Case DataBaseTypeEnum.OracleClient
+                    Case DataBaseTypeEnum.ORACLE
                         strShanAttachCondition &= " and (AllowedCustomerType is null or substr(AllowedCustomerType," & customerBaseType & ",1)=1) "
                 End Select
             End If
@@ -239,9 +239,9 @@ Public Class dAccountTypeBR : Inherits DataCommon
             strShanAttachCondition = String.Empty
             If customerBaseType > 0 Then
                 Select Case DBType
-                    Case DataBaseTypeEnum.SqlClient
+                    Case DataBaseTypeEnum.SQLSERVER
                         strShanAttachCondition &= " and (AllowedCustomerType is null or substring(AllowedCustomerType," & customerBaseType & ",1)=1) "
-                    Case DataBaseTypeEnum.OracleClient
+                    Case DataBaseTypeEnum.ORACLE
                         strShanAttachCondition &= " and (AllowedCustomerType is null or substr(AllowedCustomerType," & customerBaseType & ",1)=1) "
                 End Select
             End If
@@ -362,7 +362,7 @@ Public Class dAccountTypeBR : Inherits DataCommon
         Dim vObject As Object
         Try
             Dim vSqlStr As String
-            If DBType = DataBaseTypeEnum.OracleClient Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
                 ' Oracle SubStr with -6 and SQL Server RIGHT with 6 both take the last six
                 ' characters. Keep both branches in step.
                 vSqlStr = "select min(acno) from finalacno where acno not in " &
@@ -390,7 +390,7 @@ Public Class dAccountTypeBR : Inherits DataCommon
         Dim vObject As Object
         Try
             Dim vSqlStr As String
-            If DBType = DataBaseTypeEnum.OracleClient Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
                 ' The suffix is padded to six digits before comparing. Example: pAcNo 1234 gives
                 ' '001234', and 10012345 gives '012345'. Without the padding, shorter numbers
                 ' would not match the six-character right part of AcNo.
@@ -427,7 +427,7 @@ Public Class dAccountTypeBR : Inherits DataCommon
     Function GetValidListForMultipleCurrencyAccount(ByVal pBranchCode As Integer, ByVal pCurrency As String, ByVal pAcNo As Long, ByVal pCustNo As Integer, ByVal pBaseType As Int16) As DataTable
         Try
             Dim vSqlStr As String
-            If DBType = DataBaseTypeEnum.OracleClient Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
                 vSqlStr = "Select A.Code,A.AlphaCode,A.BaseType,A.CurrencyCode,A.AccountName " _
                 & " From AccountType A,AccountTypeBranchParameters B, " _
                 & " (Select A.BorrowerAcType From AccountType A,AccountTypeBranchParameters B " _
@@ -495,7 +495,7 @@ Public Class dAccountTypeBR : Inherits DataCommon
         Dim dt As DataTable = Nothing
         Try
             Dim strsql As String
-            If DBType = DataBaseTypeEnum.OracleClient Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
                 strsql = "select" _
                     & " nvl(CreditInterestRoundOff,0) as CreditInterestRoundOff" _
                     & ",nvl(MinInterestTopay,0) as  MinInterestTopay" _
@@ -533,7 +533,7 @@ Public Class dAccountTypeBR : Inherits DataCommon
         Dim vObject As Object
         Dim vQuery As String
         Try
-            If DBType = DataBaseTypeEnum.OracleClient Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
                 vQuery = " select nvl(PassbookPrintingAllow,0) from AccountTypeBranchParameters " _
                     & " where BranchCode =" & pBranchCode _
                     & " and Code=" & pAcType _
@@ -620,17 +620,17 @@ Public Class dAccountTypeBR : Inherits DataCommon
             End If
             If customerBaseType > 0 Then
                 Select Case DBType
-                    Case DataBaseTypeEnum.SqlClient
+                    Case DataBaseTypeEnum.SQLSERVER
                         strShanAttachCondition &= " and (AllowedCustomerType is null or substring(AllowedCustomerType," & customerBaseType & ",1)=1) "
-                    Case DataBaseTypeEnum.OracleClient
+                    Case DataBaseTypeEnum.ORACLE
                         strShanAttachCondition &= " and (AllowedCustomerType is null or substr(AllowedCustomerType," & customerBaseType & ",1)=1) "
                 End Select
             End If
             If mSecType <> 0 Then
                 Select Case DBType
-                    Case DataBaseTypeEnum.SqlClient
+                    Case DataBaseTypeEnum.SQLSERVER
                         strShanAttachCondition &= " and isnull(SECURITYTYPE,0) =  " & mSecType
-                    Case DataBaseTypeEnum.OracleClient
+                    Case DataBaseTypeEnum.ORACLE
                         strShanAttachCondition &= " and nvl(SECURITYTYPE,0) =  " & mSecType
                 End Select
             End If

@@ -125,7 +125,7 @@ Partial Public Class dAccounts
                     Else
                         strGLPLQuery = "Select A.Acno,A.Name,nvl((Case When G.AccountNature=" & GLPLAccountNatureEnum.GLPayable & " or G.AccountNature=" & GLPLAccountNatureEnum.GLReceivalbe & " Then (Select nvl(PANForCashAmount,0) From RemitParameters Where AccountCode=G.Acno And Type=" & remParam & ") Else 0 End),0) as PANLimit,A.CurrencyCode " & " From Accounts A,GLPL G Where G.AccountNature=" & pAcNature & " And A.Acno=G.Acno And A.Authorised=0 And NVL(A.Status,0)<>9 And A.ProcessOver=1 and A.Acno not in (SElect  AcNo from ConstituentBank ) and nvl(a.SocietyMember,0) = 1   Order By A.Acno"
                     End If
-                ElseIf (DBType = DataBaseTypeEnum.SQL) Then
+                ElseIf (DBType = DataBaseTypeEnum.SQLSERVER) Then
                     If ForRemitanceReport = 0 Then
                         strGLPLQuery = "Select A.Acno,A.Name,PANLimit=isnull((Case When G.AccountNature=" & GLPLAccountNatureEnum.GLPayable & " or G.AccountNature=" & GLPLAccountNatureEnum.GLReceivalbe & " Then (Select IsNull(PANForCashAmount,0) From RemitParameters Where AccountCode=G.Acno And Type=" & remParam & ") Else 0 End),0),A.CurrencyCode From Accounts A,GLPL G Where G.AccountNature=" & pAcNature & " And A.Acno=G.Acno And A.Authorised=0 And IsNull(A.Status,0)<>9 And A.ProcessOver=1 and isnull(a.SocietyMember,0) = 1  Order By A.Acno "
                     Else
@@ -139,7 +139,7 @@ Partial Public Class dAccounts
                     Else
                         strGLPLQuery = "Select A.Acno,A.Name,nvl((Case When G.AccountNature=" & GLPLAccountNatureEnum.GLPayable & " or G.AccountNature=" & GLPLAccountNatureEnum.GLReceivalbe & " Then (Select nvl(PANForCashAmount,0) From RemitParameters Where AccountCode=G.Acno And Type=" & remParam & ") Else 0 End),0) as PANLimit,A.CurrencyCode " & " From Accounts A,GLPL G Where G.AccountNature=" & pAcNature & " And A.Acno=G.Acno And A.Authorised=0 And NVL(A.Status,0)<>9 And A.ProcessOver=1 and A.Acno not in (SElect  AcNo from ConstituentBank ) Order By A.Acno"
                     End If
-                ElseIf (DBType = DataBaseTypeEnum.SQL) Then
+                ElseIf (DBType = DataBaseTypeEnum.SQLSERVER) Then
                     If ForRemitanceReport = 0 Then
                         strGLPLQuery = "Select A.Acno,A.Name,PANLimit=isnull((Case When G.AccountNature=" & GLPLAccountNatureEnum.GLPayable & " or G.AccountNature=" & GLPLAccountNatureEnum.GLReceivalbe & " Then (Select IsNull(PANForCashAmount,0) From RemitParameters Where AccountCode=G.Acno And Type=" & remParam & ") Else 0 End),0),A.CurrencyCode From Accounts A,GLPL G Where G.AccountNature=" & pAcNature & " And A.Acno=G.Acno And A.Authorised=0 And IsNull(A.Status,0)<>9 And A.ProcessOver=1 Order By A.Acno"
                     Else
@@ -173,7 +173,7 @@ Partial Public Class dAccounts
         Try
             If (DBType = DataBaseTypeEnum.ORACLE) Then
                 strGLPLQuery = "Select A.Acno,A.Name, decode(G.AccountNature," & GLPLAccountNatureEnum.GLPayable & ",(Select Nvl(PANForCashAmount,0) From RemitParameters Where AccountCode=G.Acno And Type=" & RemittanceParam.SoldAmount & "), 0) as PANLimit,A.CurrencyCode " & " From Accounts A,GLPL G,RemitParameters r Where G.AccountNature=" & pAcNature & " And A.Acno=G.Acno And A.Authorised=0 And NVL(A.Status,0)<>9 And A.ProcessOver=1 and r.AccountCode =g.Acno  Order By A.Acno"
-            ElseIf (DBType = DataBaseTypeEnum.SQL) Then
+            ElseIf (DBType = DataBaseTypeEnum.SQLSERVER) Then
                 strGLPLQuery = "Select A.Acno,A.Name,PANLimit=Case When G.AccountNature=" & GLPLAccountNatureEnum.GLPayable & " Then(Select IsNull(PANForCashAmount,0) From RemitParameters Where AccountCode=G.Acno And Type=" & RemittanceParam.SoldAmount & ") Else 0 End,A.CurrencyCode From Accounts A,GLPL G,RemitParameters r Where G.AccountNature=" & pAcNature & " And A.Acno=G.Acno And A.Authorised=0 And IsNull(A.Status,0)<>9 And A.ProcessOver=1 and r.AccountCode =g.Acno  Order By A.Acno"
             End If
             Return OpenDataTable(strGLPLQuery, TableName)
@@ -188,7 +188,7 @@ Partial Public Class dAccounts
                 ' This excludes by ConstituentBank.glacno, not by AcNo as in
                 ' GetListByGLPLAcNature.
                 strGLPLQuery = "Select A.Acno,A.Name, decode(G.AccountNature," & GLPLAccountNatureEnum.GLPayable & ",(Select Nvl(PANForCashAmount,0) From RemitParameters Where AccountCode=G.Acno And Type=" & RemittanceParam.SoldAmount & "), 0) as PANLimit,A.CurrencyCode " & " From Accounts A,GLPL G,RemitParameters r Where G.AccountNature=" & pAcNature & " And A.Acno=G.Acno And A.Authorised=0 And NVL(A.Status,0)<>9 And A.ProcessOver=1 and r.AccountCode =g.Acno and g.acno not in(select glacno from ConstituentBank) Order By A.Acno"
-            ElseIf (DBType = DataBaseTypeEnum.SQL) Then
+            ElseIf (DBType = DataBaseTypeEnum.SQLSERVER) Then
                 strGLPLQuery = "Select A.Acno,A.Name,PANLimit=Case When G.AccountNature=" & GLPLAccountNatureEnum.GLPayable & " Then(Select IsNull(PANForCashAmount,0) From RemitParameters Where AccountCode=G.Acno And Type=" & RemittanceParam.SoldAmount & ") Else 0 End,A.CurrencyCode From Accounts A,GLPL G,RemitParameters r Where G.AccountNature=" & pAcNature & " And A.Acno=G.Acno And A.Authorised=0 And IsNull(A.Status,0)<>9 And A.ProcessOver=1 and r.AccountCode =g.Acno and g.acno not in(select glacno from ConstituentBank)  Order By A.Acno"
             End If
             Return OpenDataTable(strGLPLQuery, TableName)

@@ -270,7 +270,7 @@ Partial Public Class dAccounts
         Try
             ' Only SQL Server and Oracle are handled. Any other DBType returns Nothing, not an
             ' empty table.
-            If DBType = DataBaseTypeEnum.SQL Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
 
                 Select Case nBankNature
                     Case BankNature.GSCO, BankNature.GSCMFACT

@@ -31,7 +31,7 @@ Partial Public Class dAccounts
             strTrnAcCondn = "" : strOpBalTrnAcCondn = ""
             ' Oracle takes the column alias after the expression and SQL Server takes it as
             ' alias = expression. Every netbal expression must keep its dialect's form.
-            If DBType = DataBaseTypeEnum.OracleClient Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
                 strNetBalQry = "nvl(ab.ClearBalance, 0) + nvl(ab.PendingClg, 0) netbal "
                 strNetBalQrygl = "nvl(ab.closingbalance,0) netbal "
             Else
@@ -52,7 +52,7 @@ Partial Public Class dAccounts
                     ' sit in a different month table than the report date itself.
                     strOpBalTrnAcCondn = " and d.trndate='" & GetDateStringForSQL(CDate(pTrnDate).AddDays(-1), False) & "'"
                     strOpBalTrnTable = GetTrnMonthTableName(CDate(pTrnDate).AddDays(-1), True)
-                    If DBType = DataBaseTypeEnum.OracleClient Then
+                    If DBType = DataBaseTypeEnum.ORACLE Then
                         ' The net balance falls back in three steps. First it takes the
                         ' closing balance stored for the report date. If there is none, it
                         ' takes the opening balance of the earliest later balances row, which
@@ -86,7 +86,7 @@ Partial Public Class dAccounts
             ' dropped when its connection closes, so every later query must run on the same
             ' open connection until cnClose in Finally. On Oracle these are ordinary tables
             ' and Finally drops them by name.
-            If DBType = DataBaseTypeEnum.SQLClient Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 ' The suffix is the time as hhmmss plus a random 0 to 999, so each run gets
                 ' distinct working table names, for example tmpAcView143005512.
                 strTodayTransView = "#tmpAcView" & Format(Now(), "hhmmss") & Int(Rnd() * 1000)
@@ -104,7 +104,7 @@ Partial Public Class dAccounts
                 ' strOpBalTrnTable is otherwise set only in the back-dated branch, and the
                 ' previous-day count below needs it.
                 strOpBalTrnTable = GetTrnMonthTableName(CDate(pTrnDate).AddDays(-1), True)
-                If DBType = DataBaseTypeEnum.OracleClient Then
+                If DBType = DataBaseTypeEnum.ORACLE Then
                     ' Customer accounts exclude basetype 1 and 12, and basetype 1 accounts are
                     ' read separately below from BranchGLPL. Accounts with status 9 still
                     ' appear if their closing date is on or after the report date. Rows listed
@@ -136,7 +136,7 @@ Partial Public Class dAccounts
                        & GetDateStringForSQL(pTrnDate, False) & "' and a.acno not in (select acno from accountstmtview) order by b.code,right(cast(ab.acno as varchar(13)),6)")
                 End If
             Else
-                If DBType = DataBaseTypeEnum.OracleClient Then
+                If DBType = DataBaseTypeEnum.ORACLE Then
                     strBuilder.Append("create table " & tmpBckDated & " as select distinct d.acno  from " & strAcTransTable _
                           & " d,accounts a where d.acno=a.acno " & strTrnAcCondn _
                           & " and d.authorised=1 and d.status=0 and (d.type<27 or d.type is null) and a.basetype not in (1,12) and a.openingdate<='" _
@@ -148,14 +148,14 @@ Partial Public Class dAccounts
                           & GetDateStringForSQL(pTrnDate, False) & "'")
                 End If
 
-                If DBType = DataBaseTypeEnum.SQLClient Then
+                If DBType = DataBaseTypeEnum.SQLSERVER Then
                     ExecuteQuery(strBuilder.ToString, False, 180)
                 Else
                     ExecuteQuery(strBuilder.ToString, True, 180)
                 End If
                 strBuilder.Length = 0
 
-                If DBType = DataBaseTypeEnum.OracleClient Then
+                If DBType = DataBaseTypeEnum.ORACLE Then
                     strBuilder.Append("create table " & strTodayTransView _
                        & " as select b.code as bcode,b.name as bname,at.code,at.alphacode,a.acno,a.name," _
                        & strNetBalQry & ",a.currencycode, case when ac.acno is not null then 1 else 0 end TodayInd " _
@@ -179,7 +179,7 @@ Partial Public Class dAccounts
                        & GetDateStringForSQL(pTrnDate, False) & "' and a.acno not in (select acno from accountstmtview) order by b.code,right(cast(ab.acno as varchar(13)),6)")
                 End If
             End If
-            If DBType = DataBaseTypeEnum.SQLClient Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 ExecuteQuery(strBuilder.ToString, False, 180)
             Else
                 ExecuteQuery(strBuilder.ToString, True, 180)
@@ -187,7 +187,7 @@ Partial Public Class dAccounts
             strBuilder.Length = 0
 
             If UCase(strAcTransTable) = "DAILYTRANSACTIONS" Then
-                If DBType = DataBaseTypeEnum.OracleClient Then
+                If DBType = DataBaseTypeEnum.ORACLE Then
                     ' GL accounts with status 9 are left out regardless of closing date,
                     ' unlike the customer accounts above.
                     strBuilder.Append("create table " & strPrevTransView & " as select b.code as bcode,b.name as bname,at.code,at.alphacode,a.acno,a.name," _
@@ -213,7 +213,7 @@ Partial Public Class dAccounts
                 ' tmpBckDated was already filled with customer accounts above, so it must be
                 ' dropped before the same name is reused for GL accounts.
                 DropTableExist(tmpBckDated, False)
-                If DBType = DataBaseTypeEnum.OracleClient Then
+                If DBType = DataBaseTypeEnum.ORACLE Then
                     strBuilder.Append("create table " & tmpBckDated & " as select distinct d.acno from " & strAcTransTable _
                         & " d,accounts a,branchglpl b where d.acno=a.acno " & strTrnAcCondn _
                         & " and d.authorised=1 and d.status=0 and (d.type<27 or d.type is null) and a.basetype=1" _
@@ -225,13 +225,13 @@ Partial Public Class dAccounts
                         & " and b.acno=a.acno and d.acno=b.acno ")
                 End If
 
-                If DBType = DataBaseTypeEnum.SQLClient Then
+                If DBType = DataBaseTypeEnum.SQLSERVER Then
                     ExecuteQuery(strBuilder.ToString, False, 180)
                 Else
                     ExecuteQuery(strBuilder.ToString, True, 180)
                 End If
                 strBuilder.Length = 0
-                If DBType = DataBaseTypeEnum.OracleClient Then
+                If DBType = DataBaseTypeEnum.ORACLE Then
                     strBuilder.Append("create table " & strPrevTransView & " as select b.code as bcode,b.name as bname,at.code,at.alphacode,a.acno,a.name," _
                         & strNetBalQrygl & ",a.currencycode, case when ac.acno is not null then 1 else 0 end TodayInd " _
                         & " from accounttype at,accounts a,BranchMaster b,BranchGLPL ab," & tmpBckDated & " ac where at.basetype=1 and a.acno+=ac.acno and a.acno=ab.acno and b.code=ab.branchcode and at.code=a.actype " _
@@ -251,13 +251,13 @@ Partial Public Class dAccounts
 
                 End If
             End If
-            If DBType = DataBaseTypeEnum.SQLClient Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 ExecuteQuery(strBuilder.ToString, False, 180)
             Else
                 ExecuteQuery(strBuilder.ToString, True, 180)
             End If
             strBuilder.Length = 0
-            If DBType = DataBaseTypeEnum.OracleClient Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
                 ' GL rows are kept only when the balance is non-zero or the account had a
                 ' counted transaction on the date. Customer account rows are always kept. Both
                 ' dialects send the same text here.
@@ -322,7 +322,7 @@ Partial Public Class dAccounts
             End If
             ' On SQL Server, closing the connection removes the "#" tables. On Oracle each
             ' table that was named is dropped explicitly.
-            If DBType = DataBaseTypeEnum.SQLClient Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 cnClose()
             Else
                 If strTodayTransView.Trim <> "" Then

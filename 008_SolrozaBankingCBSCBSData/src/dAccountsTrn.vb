@@ -5,7 +5,7 @@ Imports System.Transactions
 Imports VB = Microsoft.VisualBasic
 Imports Microsoft.VisualBasic.Compatibility
 Imports System.Text
-Imports iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports Solroza.Banking.CBS.Enums
 
 Partial Public Class dAccountsTrn

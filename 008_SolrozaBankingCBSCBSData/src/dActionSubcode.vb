@@ -1,7 +1,7 @@
 Imports System.Web
 Imports System.Data
 Imports Solroza.Banking.CBS.CBSData.basDBLib
-Imports iCBSEnums.Enums
+Imports Solroza.Banking.CBS.Enums
 
 
 Public Class dActionSubcode

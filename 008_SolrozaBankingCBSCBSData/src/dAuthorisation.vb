@@ -93,7 +93,7 @@ Public Class dAuthorisation : Inherits DataCommon
             ' counts while the working date is on or before the 6th, and only if its document
             ' renewal date has not passed.
             If blnDoNotCheckLimitAutho Then
-                If DBType = EnumClass.DataBaseTypeEnum.OracleClient Then
+                If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                     strTrnFor = " and renewaldate is not null and" & _
                     " (to_date(renewaldate) + " & intAuthoDueDays & ")" & _
                     " >= '" & WorkingDate.ToString(SQLDATEFORMAT) & "'" & _
@@ -108,7 +108,7 @@ Public Class dAuthorisation : Inherits DataCommon
             ' A limit with no stock renewal date always passes. Otherwise the stock renewal date
             ' plus the due days must reach the working date, and todatint must be 0 or null.
             If blnDoNotCheckLimitSubAutho Then
-                If DBType = EnumClass.DataBaseTypeEnum.OracleClient Then
+                If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                     strTrnFor = strTrnFor & _
                                 " AND (stockrenewaldate IS NULL or ((stockrenewaldate + " & intAuthoDueDays & ") >='" & GetDateStringForSQL(WorkingDate) & "' and " & GetIsNullForSQL() & "(todatint,0)=0)) "
                 Else
@@ -156,7 +156,7 @@ Public Class dAuthorisation : Inherits DataCommon
                     ' frozen amounts are deducted. Example: balance 1000 and a debit of 200 with
                     ' drawing power 500 gives 1300.
                     If (AuthoId = EnumClass.AuthoIDEnum.NewAccountCreditTransferClearing) OrElse (showPostTrn = 1 AndAlso (AuthoId = EnumClass.AuthoIDEnum.TransferCheques Or AuthoId = EnumClass.AuthoIDEnum.NewAccountTransfer)) Then
-                        If DBType = EnumClass.DataBaseTypeEnum.OracleClient Then
+                        If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                             strQuery = strQuery & " NVL(" & _
                                                   "case when al.crdr < 4 then " & _
                                                   "nvl((select clearbalance from accountmaster where acno = al.acno),0) + nvl(al.amount,0) + " & _
@@ -187,7 +187,7 @@ Public Class dAuthorisation : Inherits DataCommon
                     ' rows with status 0, authorised 0 and type below 26. Example: 1000 + 200 - 50
                     ' - 100 + 500 + 0 = 1550.
                     If (AuthoId = EnumClass.AuthoIDEnum.NewAccountCreditTransferClearing OrElse showPostTrn = 1 AndAlso (AuthoId = EnumClass.AuthoIDEnum.TransferCheques OrElse AuthoId = EnumClass.AuthoIDEnum.NewAccountTransfer)) Then
-                        If DBType = EnumClass.DataBaseTypeEnum.OracleClient Then
+                        If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                             strQuery = strQuery & " NVL((select ClearBalance " & _
                                                     "+ NVL((select NVL(sum(amount),0) from dailytransactions where crdr < 4 and status = 0 and authorised = 0 and type < 26 and acno = al.acno),0) " & _
                                                     "- NVL((select NVL(sum(amount),0) from dailytransactions where crdr > 3  and status = 0 and authorised = 0 and type < 26 and acno =  al.acno),0) " & _
@@ -509,7 +509,7 @@ Public Class dAuthorisation : Inherits DataCommon
                         End If
                     ElseIf AuthoId = EnumClass.AuthoIDEnum.CustomerCorrectionSiBiAutho Then
 
-                        If DBType = EnumClass.DataBaseTypeEnum.OracleClient Then
+                        If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                             ' On Oracle, a reason code matches when it appears with a comma on
                             ' both sides inside ReasonCode, or when it equals the whole of
                             ' ReasonCode. Example: ReasonCode ",3,7," joins master codes 3 and 7
@@ -578,7 +578,7 @@ Public Class dAuthorisation : Inherits DataCommon
                 ' ...123456 opened at 10:00 and at 10:05 show once, as the 10:00 account.
                 Case EnumClass.AuthoIDEnum.AccountAutho
                     If BankNature = EnumClass.BankNatureEnum.ZalviTec OrElse BankNature = EnumClass.BankNatureEnum.Priverel OrElse BankNature = EnumClass.BankNatureEnum.Lantevio Then
-                        If DBType = EnumClass.DataBaseTypeEnum.OracleClient Then
+                        If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                             strQuery = "select a.acno,a.name,u.alphacode as opr,a.operator,a.basetype,a.EntryNode as Node,a.IsMOF " &
                                        "from accounts a,users u where a.operator=u.code and a.authorised=1 " &
                                        " and a.processover=1 and a.branchcode=" & BranchID & strSectionWise
@@ -613,7 +613,7 @@ Public Class dAuthorisation : Inherits DataCommon
                         End If
                     End If
                 Case EnumClass.AuthoIDEnum.AccountCorrectionAutho
-                    If DBType = EnumClass.DataBaseTypeEnum.OracleClient Then
+                    If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                         strQuery = "select a.acno,a.name,u.alphacode as opr,a.lastcorrectionopr,(select corrdate from changehistory where acno = a.acno and rownum < 2) CorrDate " &
                                     "from accounts a left outer join changehistory c on a.acno = c.acno and c.authorised <> 1,users u " &
                                     " where a.lastcorrectionopr=u.code and a.authorised=2 and a.processover=1 and a.branchcode=" & BranchID & strSectionWise & " order by a.acno "
@@ -648,7 +648,7 @@ Public Class dAuthorisation : Inherits DataCommon
                         End If
                     End If
                 Case EnumClass.AuthoIDEnum.AccountFreezeAutho
-                    If DBType = EnumClass.DataBaseTypeEnum.OracleClient Then
+                    If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                         strQuery = "select a.acno,a.name,u.alphacode as opr,a.lastcorrectionopr,(select corrdate from changehistory where acno = a.acno and rownum < 2) CorrDate" &
                                    " from accounts a left outer join changehistory c on a.acno = c.acno and c.authorised <> 1,users u  where a.lastcorrectionopr=u.code " &
                                    "and a.authorised=2 and a.processover=1 and a.branchcode=" & BranchID & strSectionWise &
@@ -675,7 +675,7 @@ Public Class dAuthorisation : Inherits DataCommon
 
 
                 Case EnumClass.AuthoIDEnum.AccountFreeze_LienAutho
-                    If DBType = EnumClass.DataBaseTypeEnum.OracleClient Then
+                    If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                         strQuery = "select a.acno,a.name,u.alphacode as opr,a.lastcorrectionopr,(select corrdate from changehistory where acno = a.acno and rownum < 2) CorrDate" &
                                    " from accounts a left outer join changehistory c on a.acno = c.acno and c.authorised <> 1,users u  where a.lastcorrectionopr=u.code " &
                                    "and a.authorised=2 and a.processover=1 and a.branchcode=" & BranchID & strSectionWise &
@@ -758,7 +758,7 @@ Public Class dAuthorisation : Inherits DataCommon
                     End If
 
                 Case EnumClass.AuthoIDEnum.TDClose, EnumClass.AuthoIDEnum.CallBackAccount
-                    If DBType = EnumClass.DataBaseTypeEnum.OracleClient Then
+                    If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                         ' TDClose and CallBackAccount both list unauthorised user records with
                         ' indicator 0. TDClose takes usertype 0 or null and CallBackAccount takes
                         ' any other usertype.
@@ -801,7 +801,7 @@ Public Class dAuthorisation : Inherits DataCommon
                     End If
 
                 Case EnumClass.AuthoIDEnum.UserCorrectionAutho
-                    If DBType = EnumClass.DataBaseTypeEnum.OracleClient Then
+                    If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                         ' User corrections are authorised 2. Indicator 9 is shown as Deletion and
                         ' anything else as Correction.
                         strQuery = "select u.code,u.alphacode,u.name,p.name as pleveldesc, " & _
@@ -1296,14 +1296,14 @@ Public Class dAuthorisation : Inherits DataCommon
                 Case EnumClass.AuthoIDEnum.FirstCashWithdraw ''For Terminal autho
                     ''Tables users and cashiertransactions can be linked by cashierid=code columns
                     strQuery = "select d.auto as recno,d.trndate,d.acno," & _
-                                IIf(DBType = EnumClass.DataBaseTypeEnum.OracleClient, _
+                                IIf(DBType = EnumClass.DataBaseTypeEnum.ORACLE, _
                                 "cast(a.name as nvarchar2(1000)) as name,cast(t.name as nvarchar2(1000)) as trntype,", _
                                 "a.name,t.name as trntype,") & _
                                 " d.chequenumber,d.amount,d.crdr,u.alphacode,d.entrynode,c.optionid,c.auto as cashierauto,u.code," & _
                                GetIsNullForSQL() & "((select " & GetIsNullForSQL() & "(rm.commission,0)+" & GetIsNullForSQL() & "(rm.exchange,0) " & _
                                "from trnremitdetails rm where rm.auto=d.auto and rm.trndate=d.trndate and rm.branchcode=d.branchcode),0)as rmcmexch," & _
                                "d.vouchertype,d.currencycode,d.currencyrate,d.currencyamount,c.depositnumber," & _
-                               IIf(DBType = EnumClass.DataBaseTypeEnum.OracleClient, _
+                               IIf(DBType = EnumClass.DataBaseTypeEnum.ORACLE, _
                                "cast(CASE WHEN d.crdr < 4 THEN 'Credit' ELSE 'Debit' END as nvarchar2(1000)) AS CrDrDesc ", _
                                " CASE WHEN d.crdr < 4 THEN 'Credit' ELSE 'Debit' END AS CrDrDesc ") & _
                                " from dailytransactions d,accounts a,users u, transactiontype t,cashiertransactions c " & _
@@ -1340,11 +1340,11 @@ Public Class dAuthorisation : Inherits DataCommon
                         ' second select has the same type as the first. UNION requires matching
                         ' types.
                         strQuery = strQuery & "select c.auto as recno,c.trndate,c.acno," & _
-                                              IIf(DBType = EnumClass.DataBaseTypeEnum.OracleClient, _
+                                              IIf(DBType = EnumClass.DataBaseTypeEnum.ORACLE, _
                                                   "cast('' as nvarchar2(1000)) as name,cast('MultipleCash' as nvarchar2(1000)) as trntype,", _
                                                   "'' as name,'MultipleCash' as trntype,") & _
                                               " 0 as chequenumber,c.amount,1 as crdr,u.alphacode,c.entrynode,c.optionid,c.auto as cashierauto,u.code,0 as rmcmexch,0 as vouchertype,C.currencycode,c.currencyrate,c.currencyamount,c.depositnumber," & _
-                                              IIf(DBType = EnumClass.DataBaseTypeEnum.OracleClient, _
+                                              IIf(DBType = EnumClass.DataBaseTypeEnum.ORACLE, _
                                                   "cast('Credit' as nvarchar2(1000)) as CrDrDesc ", _
                                                   "'Credit' AS CrDrDesc ") & _
                                               " from cashiertransactions c,users u where c.cashierid=u.code and c.optionid=9 " & _
@@ -1508,7 +1508,7 @@ Public Class dAuthorisation : Inherits DataCommon
                                  " order by c.ChestAuto "
 
                 Case EnumClass.AuthoIDEnum.ClientDematAutho
-                    If DBType = EnumClass.DataBaseTypeEnum.OracleClient Then
+                    If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                         ' The entry date is converted to dd-mm-yyyy text (style 105 on SQL
                         ' Server), so callers receive it as text, not as a date.
                         strQuery = "select c.Auto,to_Date(c.entrydate,'DD-MM-YYYY') as EntryDate," & _

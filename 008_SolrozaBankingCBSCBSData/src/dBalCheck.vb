@@ -116,7 +116,7 @@ Public Class dBalCheck
         Try
             Dim strQuery As String
 
-            If DBType = Enums.DataBaseTypeEnum.Oracle Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                 strQuery = "select g.acno, a.name, g.clearbalance, g.dayendminbal, g.dayendmaxbal from glpl g , accounts a where  a.acno = g.acno and ((g.clearbalance < g.dayendminbal and nvl(g.dayendminbal,0)<>0) or (g.clearbalance > g.dayendmaxbal and nvl(g.dayendmaxbal,0)<>0)) order by g.acno"
             Else
                 strQuery = "select g.acno, a.name, g.clearbalance, g.dayendminbal, g.dayendmaxbal from glpl g inner join accounts a on a.acno = g.acno where (g.clearbalance < g.dayendminbal and g.dayendminbal is not null) or (g.clearbalance > g.dayendmaxbal and g.dayendmaxbal is not null) order by g.acno"
@@ -145,7 +145,7 @@ Public Class dBalCheck
             strAcTableName = "accounts" & WorkingDate.ToString("yyyyMMdd")
             strAcMasterTableName = "master" & WorkingDate.ToString("yyyyMMdd")
 
-            If DBType = Enums.DataBaseTypeEnum.Oracle Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                 ' crdr 1 to 3 count as credits and 4 to 6 as debits, and only transaction
                 ' types 1 to 25 count. A null status is treated as 0. StBrkup follows a table
                 ' name to give the alias o, correlated on the outer a.acno.
@@ -159,12 +159,12 @@ Public Class dBalCheck
             End If
 
             ' drop table #dumytable should drop
-            If DBType <> Enums.DataBaseTypeEnum.MSSQL2005 Then
+            If DBType <> Enums.EnumClass.DataBaseTypeEnum.SQLServer2005 Then
                 ' On Oracle, dumytable is a permanent table and is not dropped at the end of
                 ' this method. A copy left by an earlier run must be removed here, or the
                 ' create below fails. Tab lists the schema's tables with names in upper case,
                 ' hence Upper.
-                If DBType = Enums.DataBaseTypeEnum.Oracle Then
+                If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                     strQuery = " select * from Tab where TName = Upper('dumytable')"
                     dtBalCheck = OpenDataTable(strQuery, TableName, True)
                     If dtBalCheck.Rows.Count <> 0 Then
@@ -176,26 +176,26 @@ Public Class dBalCheck
 
             ' On SQL Server, #dumytable is a session temporary table. Every later statement
             ' that reads it must run on the same connection that created it.
-            If DBType = Enums.DataBaseTypeEnum.MSSQL2005 Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLServer2005 Then
                 strQuery = " select acno, branchcode, isnull(status, 0) status into #dumytable from accounts where basetype > 1 and basetype < 6 "
-            ElseIf DBType = Enums.DataBaseTypeEnum.Oracle Then
+            ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                 strQuery = " create table dumytable as select acno, branchcode, nvl(status, 0) status  from accounts where basetype > 1 and basetype < 6 "
             End If
 
             ExecuteQuery(strQuery, False, 360)
 
-            If DBType = Enums.DataBaseTypeEnum.MSSQL2005 Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLServer2005 Then
                 ' With this primary key, each later insert must add only acnos not already
                 ' present, which is why every one of them carries a "not in" guard. A
                 ' duplicate acno in the seed rows from accounts would make this statement
                 ' fail.
                 strQuery = "alter table #dumytable add constraint pk_dumytable primary key clustered (acno)"
-            ElseIf DBType = Enums.DataBaseTypeEnum.Oracle Then
+            ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                 strQuery = "alter table dumytable add constraint pk_dumytable primary key (acno)"
             End If
             ExecuteQuery(strQuery, False, 360)
 
-            If DBType = Enums.DataBaseTypeEnum.MSSQL2005 Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLServer2005 Then
                 ' Sources are added in this order: accountmaster, the day's accounts snapshot,
                 ' the master snapshot, then accounts touched by the day's transactions. Status
                 ' is taken only from the account tables; rows from the other sources get 0.
@@ -211,7 +211,7 @@ Public Class dBalCheck
                 ' in.
                 strQuery = "insert into #dumytable select distinct d.acno, d.branchcode, 0 status from dailytransactions d, accounttype t,accounts a  where d.acno=a.acno and d.actype=a.actype and a.actype=t.code and a.currencycode=t.currencycode and d.actype = t.code and t.basetype > 1 and t.basetype < 6 and d.acno not in (select acno from #dumytable) "
                 ExecuteQuery(strQuery, False, 360)
-            ElseIf DBType = Enums.DataBaseTypeEnum.Oracle Then
+            ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                 strQuery = " insert into dumytable select acno, branchcode, 0 status from accountmaster where acno not in (select acno from dumytable) "
                 ExecuteQuery(strQuery, False, 360)
                 strQuery = " insert into dumytable select acno, branchcode, nvl(status, 0) status from " & strAcTableName & " where basetype > 1 and basetype < 6 and acno not in (select acno from dumytable) "
@@ -228,7 +228,7 @@ Public Class dBalCheck
             ' Else branch. The & "" turns a missing setting into an empty string so ToUpper
             ' does not fail on Nothing.
             If getBankNature() = 15 OrElse (ConfigurationManager.AppSettings("ACCUMSTAFFIINT") & "").ToUpper = "1" Then
-                If DBType = Enums.DataBaseTypeEnum.MSSQL2005 Then
+                If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLServer2005 Then
                     ' There is no column list, so the select order must match balcheck's
                     ' columns: acno, trndate, depositnumber, status, particulars, branchcode,
                     ' op, cr, dr, bl, ms, df. A select alias cannot be used in WHERE, so the
@@ -245,7 +245,7 @@ Public Class dBalCheck
                                " where (isnull(isnull((select o.openingbalance from " & strAcTableName & StBrkup & "), 0) + isnull((select sum(d.amount) from dailytransactions d " & StCrCondition & "), 0) " & _
                                "      - isnull((select sum(d.amount) from dailytransactions d " & StDrCondition & "), 0) - isnull((select isnull(o.clearbalance, 0) + isnull(o.pendingclg, 0)  + isnull(o.penalaccumulatedint, 0) from accountmaster " & StBrkup & "), 0), 0)) <> 0 " & _
                                " order by a.acno "
-                ElseIf DBType = Enums.DataBaseTypeEnum.Oracle Then
+                ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                     strQuery = " insert into balcheck select distinct a.acno, '" & GetDateStringForSQL(WorkingDate, False) & "' trndate, 0 as depositnumber, nvl(a.status, 0) status, lpad(' ',100,' ') as particulars, nvl(a.branchcode, 0) branchcode, " & _
                                " nvl((select o.openingbalance from " & strAcTableName & StBrkup & "), 0) As op , " & _
                                " nvl((select sum(d.amount) from dailytransactions d " & StCrCondition & "), 0) As cr , " & _
@@ -260,7 +260,7 @@ Public Class dBalCheck
                                " order by a.acno "
                 End If
             Else
-                If DBType = Enums.DataBaseTypeEnum.MSSQL2005 Then
+                If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLServer2005 Then
                     strQuery = " insert into balcheck select distinct a.acno, '" & GetDateStringForSQL(WorkingDate, False) & "' trndate, 0 as depositnumber, isnull(a.status, 0) status, space(100) particulars, isnull(a.branchcode, 0) branchcode, " & _
                                " op = isnull((select o.openingbalance from " & strAcTableName & StBrkup & "), 0), " & _
                                " cr = isnull((select sum(d.amount) from dailytransactions d " & StCrCondition & "), 0), " & _
@@ -273,7 +273,7 @@ Public Class dBalCheck
                                " where (isnull(isnull((select o.openingbalance from " & strAcTableName & StBrkup & "), 0) + isnull((select sum(d.amount) from dailytransactions d " & StCrCondition & "), 0) " & _
                                "      - isnull((select sum(d.amount) from dailytransactions d " & StDrCondition & "), 0) - isnull((select isnull(o.clearbalance, 0) + isnull(o.pendingclg, 0) + isnull(o.accumulatedint, 0) + isnull(o.penalaccumulatedint, 0) from accountmaster " & StBrkup & "), 0), 0)) <> 0 " & _
                                " order by a.acno "
-                ElseIf DBType = Enums.DataBaseTypeEnum.Oracle Then
+                ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                     strQuery = " insert into balcheck select distinct a.acno, '" & GetDateStringForSQL(WorkingDate, False) & "' trndate, 0 as depositnumber, nvl(a.status, 0) status, lpad(' ',100,' ') as particulars, nvl(a.branchcode, 0) branchcode, " & _
                                " nvl((select o.openingbalance from " & strAcTableName & StBrkup & "), 0) As op , " & _
                                " nvl((select sum(d.amount) from dailytransactions d " & StCrCondition & "), 0) As cr , " & _
@@ -320,8 +320,8 @@ Public Class dBalCheck
             StBrkup = " o where o.acno = a.acno "
 
             'dropping  table should drop
-            If DBType <> Enums.DataBaseTypeEnum.MSSQL2005 Then
-                If DBType = Enums.DataBaseTypeEnum.Oracle Then
+            If DBType <> Enums.EnumClass.DataBaseTypeEnum.SQLServer2005 Then
+                If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                     ' This drops a leftover Oracle dumytable, for the same reason as in the
                     ' account-master check.
                     strQuery = " select * from tab where TName = Upper('dumytable')"
@@ -333,25 +333,25 @@ Public Class dBalCheck
                 End If
             End If
 
-            If DBType = Enums.DataBaseTypeEnum.MSSQL2005 Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLServer2005 Then
                 ' The GL/PL key set is seeded from basetype 1 accounts. The acno primary key
                 ' and the "not in" guards below follow the same rules as the account-master
                 ' check.
                 strQuery = " select acno, branchcode, isnull(status, 0) status into #dumytable from accounts where basetype = 1 "
-            ElseIf DBType = Enums.DataBaseTypeEnum.Oracle Then
+            ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                 strQuery = " create table dumytable as  select acno, branchcode, nvl(status, 0)as status  from accounts where basetype = 1 "
             End If
 
             ExecuteQuery(strQuery, False, 360)
 
-            If DBType = Enums.DataBaseTypeEnum.MSSQL2005 Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLServer2005 Then
                 strQuery = "alter table #dumytable add constraint pk_dumytable primary key clustered (acno)"
-            ElseIf DBType = Enums.DataBaseTypeEnum.Oracle Then
+            ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                 strQuery = "alter table dumytable add constraint pk_dumytable primary key (acno)"
             End If
             ExecuteQuery(strQuery, False, 360)
 
-            If DBType = Enums.DataBaseTypeEnum.MSSQL2005 Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLServer2005 Then
                 ' Sources are added in this order: glpl, the day's accounts snapshot, the glpl
                 ' snapshot, then accounts touched by the day's transactions.
                 strQuery = "insert into #dumytable select acno, branchcode, 0 status from glpl where acno not in (select acno from #dumytable) "
@@ -362,7 +362,7 @@ Public Class dBalCheck
                 ExecuteQuery(strQuery, False, 360)
                 strQuery = "insert into #dumytable select distinct d.acno, d.branchcode, 0 status from dailytransactions d, accounttype t, accounts a where a.acno=d.acno and a.actype=d.actype and a.actype=t.code and a.currencycode=t.currencycode and d.actype = t.code and t.basetype = 1 and d.acno not in (select acno from #dumytable) "
                 ExecuteQuery(strQuery, False, 360)
-            ElseIf DBType = Enums.DataBaseTypeEnum.Oracle Then
+            ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                 strQuery = " insert into dumytable select acno, branchcode, 0 as status from glpl where acno not in (select acno from dumytable) "
                 ExecuteQuery(strQuery, False, 360)
                 strQuery = " insert into dumytable select acno, branchcode, nvl(status, 0) as  status from " & strAcTableName & " where basetype = 1 and acno not in (select acno from dumytable) "
@@ -379,7 +379,7 @@ Public Class dBalCheck
             ' or their results are lost.
             strQuery = " delete balcheck where trndate = '" & GetDateStringForSQL(WorkingDate, False) & "'"
             ExecuteQuery(strQuery, False, 360)
-            If DBType = Enums.DataBaseTypeEnum.MSSQL2005 Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLServer2005 Then
                 strQuery = " insert into balcheck select distinct a.acno, '" & GetDateStringForSQL(WorkingDate, False) & "' trndate, 0 as depositnumber, isnull(a.status, 0) status, space(100) particulars, isnull(a.branchcode, 0) branchcode, " & _
                            " op = isnull((select o.openingbalance from " & strAcTableName & StBrkup & "), 0), " & _
                            " cr = isnull((select sum(d.amount) from dailytransactions d " & StCrCondition & "), 0), " & _
@@ -392,7 +392,7 @@ Public Class dBalCheck
                            " where (isnull(isnull((select o.openingbalance from " & strAcTableName & StBrkup & "), 0) + isnull((select sum(d.amount) from dailytransactions d " & StCrCondition & "), 0) " & _
                            "      - isnull((select sum(d.amount) from dailytransactions d " & StDrCondition & "), 0) - isnull((select isnull(o.clearbalance, 0) + isnull(o.pendingclg, 0) from glpl " & StBrkup & "), 0), 0)) <> 0 " & _
                            " order by a.acno "
-            ElseIf DBType = Enums.DataBaseTypeEnum.Oracle Then
+            ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                 strQuery = " insert into balcheck select distinct a.acno, '" & GetDateStringForSQL(WorkingDate, False) & "' trndate, 0 as depositnumber, nvl(a.status, 0) status, lpad(' ',100,' ') as particulars, nvl(a.branchcode, 0) branchcode, " & _
                            "  nvl((select o.openingbalance from " & strAcTableName & StBrkup & "), 0) AS op , " & _
                            "  nvl((select sum(d.amount) from dailytransactions d " & StCrCondition & "), 0) As cr , " & _
@@ -430,21 +430,21 @@ Public Class dBalCheck
             strAcTableName = "accounts" & WorkingDate.ToString("yyyyMMdd")
             strDepTableName = "Deposit" & WorkingDate.ToString("yyyyMMdd")
 
-            If DBType = Enums.DataBaseTypeEnum.MSSQL2005 Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLServer2005 Then
                 strCRDeposit = "#dumybalcheck"
                 ' The nulls in depositnumber are turned into 0 so that the primary key on
                 ' (acno, depositnumber) can be added. The zero casts fix the amount columns'
                 ' type for the later updates.
                 strQuery = "select acno, isnull(depositnumber, 0) depositnumber, branchcode, isnull(status, 0) status, cast(0 as numeric(15,2)) as openingbalance, cast(0 as numeric(15,2)) as TotalCredit, cast(0 as numeric(15,2)) as TotalDebit, cast(0 as numeric(15,2)) as CalculateBalance, cast(0 as numeric(15,2)) as ClosingBalance, cast(0 as numeric(15,2)) as Differance into " & strCRDeposit & " from depositmaster"
-            ElseIf DBType = Enums.DataBaseTypeEnum.Oracle Then
+            ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                 DropTableExist(strCRDeposit, True)
                 strQuery = "create table " & strCRDeposit & " as select acno, nvl(depositnumber, 0) depositnumber, branchcode, nvl(status, 0) status, to_number('0') as openingbalance, to_number('0') as TotalCredit, to_number('0') as TotalDebit, to_number('0') as CalculateBalance, to_number('0') as ClosingBalance, to_number('0') as Differance  from depositmaster"
             End If
             ExecuteQuery(strQuery, False, 360)
 
-            If DBType = Enums.DataBaseTypeEnum.MSSQL2005 Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLServer2005 Then
                 strQuery = "alter table " & strCRDeposit & " add constraint pk_" & strCRDeposit & " primary key clustered (acno,depositnumber)"
-            ElseIf DBType = Enums.DataBaseTypeEnum.Oracle Then
+            ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                 strQuery = "alter table " & strCRDeposit & " add constraint pk_" & strCRDeposit & " primary key (acno,depositnumber)"
             End If
             ExecuteQuery(strQuery, False, 360)
@@ -472,12 +472,12 @@ Public Class dBalCheck
             strQuery = "Update " & strCRDeposit & " set openingbalance = 0, totalcredit = 0, totaldebit = 0, calculatebalance = 0, closingbalance = 0, differance = 0"
             ExecuteQuery(strQuery, False, 360)
 
-            If DBType = Enums.DataBaseTypeEnum.MSSQL2005 Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLServer2005 Then
                 ' Status 9 gives an opening of 0. For example, deposit 10000 - partwithdrawal
                 ' 2000 + interest 500 - due 0 - interestpaid 300 + pwpaid 0 - tax 50 + pwtax 0
                 ' + excess 0 = 8150.
                 strQuery = "update " & strCRDeposit & " set openingbalance = case when o.status = 9 then 0 else isnull(o.DepositAmount, 0) - isnull(o.PartWithdrawal, 0) + isnull(o.InterestAmount, 0) - isnull(o.PartwithdrawalDue, 0) - isnull(o.InterestPaid, 0) + isnull(o.PartwithdrawalPaid, 0) - isnull(o.CummulativeTax, 0) + isnull(o.PartwithdrawalTax, 0) + isnull(o.ExcessInterest, 0) end from " & strCRDeposit & " d, " & strDepTableName & " o where d.acno = o.acno and d.depositnumber = o.depositnumber "
-            ElseIf DBType = Enums.DataBaseTypeEnum.Oracle Then
+            ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                 ' Oracle has no UPDATE ... FROM. The IN filter limits the correlated update to
                 ' rows that have a snapshot match; without it, unmatched rows would be set to
                 ' null and lose the 0 written just before.
@@ -487,11 +487,11 @@ Public Class dBalCheck
             End If
             ExecuteQuery(strQuery, False, 360)
 
-            If DBType = Enums.DataBaseTypeEnum.MSSQL2005 Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLServer2005 Then
                 ' isnull inside the subquery gives 0 to pairs with no qualifying transaction.
                 ' Transaction types 1 to 26 count here, one more than in the account checks.
                 strQuery = "update " & strCRDeposit & " set totalcredit = (select isnull(sum(d.amount),0) from dailytransactions d Where b.AcNo = d.AcNo And b.DepositNumber = d.DepositNumber and d.status = 0 and d.crdr > 0 and d.crdr < 4 and d.type > 0 and d.type < 27 and d.authorised = 1) from " & strCRDeposit & " b"
-            ElseIf DBType = Enums.DataBaseTypeEnum.Oracle Then
+            ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                 ' Only pairs that have a qualifying transaction are updated; the rest keep the
                 ' 0 set earlier.
                 strQuery = "update " & strCRDeposit & " b set totalcredit = (select nvl(sum(d.amount),0) from dailytransactions d Where b.AcNo = d.AcNo And b.DepositNumber = d.DepositNumber and d.status = 0 and d.crdr > 0 and d.crdr < 4 and d.type > 0 and d.type < 27 and d.authorised = 1) "
@@ -499,9 +499,9 @@ Public Class dBalCheck
             End If
             ExecuteQuery(strQuery, False, 360)
 
-            If DBType = Enums.DataBaseTypeEnum.MSSQL2005 Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLServer2005 Then
                 strQuery = "update " & strCRDeposit & " set totaldebit = (select isnull(sum(d.amount),0) from dailytransactions d Where b.AcNo = d.AcNo And b.DepositNumber = d.DepositNumber and d.status = 0 and d.crdr > 3 and d.crdr < 7 and d.type > 0 and d.type < 27 and d.authorised = 1) from " & strCRDeposit & " b"
-            ElseIf DBType = Enums.DataBaseTypeEnum.Oracle Then
+            ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                 strQuery = "update " & strCRDeposit & " b set totaldebit = (select nvl(sum(d.amount),0) from dailytransactions d Where b.AcNo = d.AcNo And b.DepositNumber = d.DepositNumber and d.status = 0 and d.crdr > 3 and d.crdr < 7 and d.type > 0 and d.type < 27 and d.authorised = 1) "
                 strQuery += " WHERE (b.acno, b.depositnumber) IN ( select distinct b.acno, b.depositnumber from dailytransactions d," & strCRDeposit & " b Where b.AcNo = d.AcNo And b.DepositNumber = d.DepositNumber and d.status = 0 and d.crdr > 3 and d.crdr < 7 and d.type > 0 and d.type < 27 and d.authorised = 1 )"
             End If
@@ -511,12 +511,12 @@ Public Class dBalCheck
             strQuery = "update " & strCRDeposit & " set calculatebalance = openingbalance + totalcredit - totaldebit"
             ExecuteQuery(strQuery, False, 360)
 
-            If DBType = Enums.DataBaseTypeEnum.MSSQL2005 Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLServer2005 Then
                 ' Closing uses the same formula on depositmaster. Pairs missing from
                 ' depositmaster keep a closing of 0, so any non-zero calculated balance shows
                 ' up as a difference.
                 strQuery = "update " & strCRDeposit & " set closingbalance = case when o.status = 9 then 0 else isnull(o.DepositAmount, 0) - isnull(o.PartWithdrawal, 0) + isnull(o.InterestAmount, 0) - isnull(o.PartwithdrawalDue, 0) - isnull(o.InterestPaid, 0) + isnull(o.PartwithdrawalPaid, 0) - isnull(o.CummulativeTax, 0) + IsNull(o.PartwithdrawalTax, 0) + IsNull(o.ExcessInterest, 0) end from " & strCRDeposit & " d, Depositmaster o where d.acno = o.acno and d.depositnumber = o.depositnumber"
-            ElseIf DBType = Enums.DataBaseTypeEnum.Oracle Then
+            ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                 strQuery = "update " & strCRDeposit & " d set closingbalance = (select case when o.status = 9 then 0 else nvl(o.DepositAmount, 0) - nvl(o.PartWithdrawal, 0) + nvl(o.InterestAmount, 0) - nvl(o.PartwithdrawalDue, 0) - nvl(o.InterestPaid, 0) + nvl(o.PartwithdrawalPaid, 0) - nvl(o.CummulativeTax, 0) + nvl(o.PartwithdrawalTax, 0) + nvl(o.ExcessInterest, 0) end from Depositmaster o where d.acno = o.acno and d.depositnumber = o.depositnumber) where (d.acno,d.depositnumber) in (select o.acno,o.depositnumber from " & strCRDeposit & " d,Depositmaster o where d.acno = o.acno and d.depositnumber = o.depositnumber)"
             End If
             ExecuteQuery(strQuery, False, 360)
@@ -528,12 +528,12 @@ Public Class dBalCheck
 
             ' The column order must match balcheck, as in the other checks. Rows are appended
             ' without deleting earlier rows for the date.
-            If DBType = Enums.DataBaseTypeEnum.MSSQL2005 Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLServer2005 Then
                 strQuery = " insert into balcheck select distinct acno, '" & GetDateStringForSQL(WorkingDate, False) & "' trndate, " & _
                         " depositnumber, status, space(100) particulars, branchcode, " & _
                         " OpeningBalance , totalcredit, totaldebit, calculatebalance, closingbalance, differance  from " & strCRDeposit & _
                         " where differance <> 0"
-            ElseIf DBType = Enums.DataBaseTypeEnum.Oracle Then
+            ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                 strQuery = " insert into balcheck select distinct acno, '" & GetDateStringForSQL(WorkingDate, False) & "' trndate, " & _
                         " depositnumber, status, lpad(' ',100,' ') as particulars, branchcode, " & _
                         " OpeningBalance , totalcredit, totaldebit, calculatebalance, closingbalance, differance  from " & strCRDeposit & _
@@ -585,11 +585,11 @@ Public Class dBalCheck
         Dim sView As String
 
         Try
-            dtBranch = dBranchMaster.GetList(Enums.myListOptions.CodeOrder, "", 0)
+            dtBranch = dBranchMaster.GetList(Enums.EnumClass.myListOptions.CodeOrder, "", 0)
             If pBaseType = 0 Then
-                dtAcType = dAccountType.GetListByBaseType(Enums.myListOptions.CodeOrder, "1,2,3,4,5,6")
+                dtAcType = dAccountType.GetListByBaseType(Enums.EnumClass.myListOptions.CodeOrder, "1,2,3,4,5,6")
             Else
-                dtAcType = dAccountType.GetListByBaseType(Enums.myListOptions.CodeOrder, pBaseType.ToString)
+                dtAcType = dAccountType.GetListByBaseType(Enums.EnumClass.myListOptions.CodeOrder, pBaseType.ToString)
             End If
 
             Randomize()
@@ -609,7 +609,7 @@ Public Class dBalCheck
 
             ' Oracle needs a random name because the table is permanent. SQL Server uses a
             ' fixed temporary name, which is private to the session.
-            If DBType = Enums.DataBaseTypeEnum.Oracle Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                 tmpBalCheck = "tmpBalChk" & CStr(Int(Rnd() * 1000)) & Now().ToString("ddMMyyHHmmssff")
                 sQuery = " create table " & tmpBalCheck & " (BranchCode int not null,AcNo Number(15) not null,depositnumber Number(6) not null, " & _
                          " CurrencyCode varchar2(10),OpBalance Number(19,4), " & _
@@ -687,7 +687,7 @@ Public Class dBalCheck
         Dim sQuery As String
         Dim lRowCount As Integer
         Try
-            If DBType = Enums.DataBaseTypeEnum.Oracle Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                 tmp1BalChk = "tmp1BalChk" & CStr(Int(Rnd() * 1000)) & Now().ToString("ddMMyyHHmmssff")
                 sQuery = " create table " & tmp1BalChk & " (BranchCode int not null,AcNo Number(15) not null,depositnumber Number(6) not null) "
             Else
@@ -766,7 +766,7 @@ Public Class dBalCheck
 
             End If
 
-            If DBType = Enums.DataBaseTypeEnum.Oracle Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                 tmp2BalChk = "tmp2BalChk" & CStr(Int(Rnd() * 1000)) & Now().ToString("ddMMyyHHmmssff")
                 sQuery = " create table " & tmp2BalChk & " (BranchCode int not null,AcNo Number(15) not null,depositnumber Number(6) not null, " & _
                          " CurrencyCode varchar2(10),OpBalance Number(19,4), " & _
@@ -814,7 +814,7 @@ Public Class dBalCheck
                 Call ExecuteQuery(sQuery, False, 180)
             End If
 
-            If DBType = Enums.DataBaseTypeEnum.Oracle Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                 If pBaseType = 1 Then
                     ' GL opening comes from the snapshot clearbalance, and the master side
                     ' from branchglpl closingbalance. Rows without a source row stay null and
@@ -938,7 +938,7 @@ Public Class dBalCheck
                             " and m.type < 26 and m.BranchCode=" & pBranchCode & " and m.AcType=" & pActype & " and m.CrDr>3  and m.acno=t.acno And m.DepositNumber = t.depositnumber) "
                     Call ExecuteQuery(sQuery, False, 180)
                 End If
-            ElseIf DBType = Enums.DataBaseTypeEnum.MSSQL2005 Then
+            ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.SQLServer2005 Then
                 ' SQL Server updates through a join, so rows with no source row are left
                 ' untouched, as null.
                 If pBaseType = 1 Then

@@ -36,7 +36,7 @@ Public Class dBalances
                 End If
             End If
 
-            If DBType = EnumClass.DataBaseTypeEnum.DBTypeOracle Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 mSQLQuery = "select nvl((select closingbalance from balances where acno=" & pAcno & " and branchcode=" & pBranchCode & " and trndate='" & pDate.ToString(SQLDATEFORMAT(False)) & "'), nvl((select * from (select openingbalance from balances where acno=" & pAcno & " and branchcode=" & pBranchCode & " and trndate>'" & pDate.ToString(SQLDATEFORMAT(False)) & "' order by trndate)where rownum < 2),(select " & sFieldName & " from " & sTblName & " where acno=" & pAcno & " and branchcode=" & pBranchCode & "))) clbal from dual"
             Else
                 mSQLQuery = "select clbal=isnull((select closingbalance from balances where acno=" & pAcno & " and branchcode=" & pBranchCode & " and trndate='" & pDate.ToString(SQLDATEFORMAT(False)) & "'), " & _
@@ -121,7 +121,7 @@ Public Class dBalances
             ' Oracle returns the opening balance of the first row on or after the start date,
             ' and an empty table when there is none; there is no fallback to the master
             ' tables.
-            If DBType = EnumClass.DataBaseTypeEnum.DBTypeOracle Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 ssql = "select * from (select openingbalance from balances " & _
                  " Where AcNo = " & dblAcNo & strbrcode
                 ssql = ssql & " and trndate >= '" & vSTrnDate.ToString(SQLDATEFORMAT(False)) & "'"
@@ -158,7 +158,7 @@ Public Class dBalances
 
             ' The Oracle path always adds accumulated interest to the closing balance of
             ' transacted accounts.
-            If DBType = EnumClass.DataBaseTypeEnum.DBTypeOracle Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 SqlStr = "Insert into Balances " & _
                  "(Acno, trndate, openingbalance, closingbalance, branchcode) " & _
                  "select distinct a.acno, b.workingdate as TrnDate, nvl(a.openingbalance, 0) as OpeningBalance, " & _
@@ -345,7 +345,7 @@ Public Class dBalances
             ' first later row, then the account's opening balance unless the account was
             ' opened on pAsOn. A NULL result reads as 0 through Val, and when no row comes
             ' back the function returns the default 0.
-            If DBType = EnumClass.DataBaseTypeEnum.DBTypeOracle Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 mSQLQuery = "select nvl((select nvl(openingbalance,0) from balances where acno=" & pAcno & str & " and trndate='" & pAsOn.ToString(SQLDATEFORMAT(False)) & "'),  nvl((select * from (select openingbalance from balances where acno=" & pAcno & str & " and trndate>'" & pAsOn.ToString(SQLDATEFORMAT(False)) & "' order by trndate)where rownum < 2), " & _
                         " (select openingbalance from accounts a where a.acno=" & pAcno & " and a.openingdate<>'" & pAsOn.ToString(SQLDATEFORMAT(False)) & "' ))) closingbalance from dual"
             Else
@@ -414,7 +414,7 @@ Public Class dBalances
         Dim mSqlStr As String
 
         Try
-            If DBType = EnumClass.DataBaseTypeEnum.DBTypeOracle Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 ' noofunits converts the balance into the unit currency, divides by the amount
                 ' per unit and rounds down. A balance of 2500 at rate 1, with 1000 per unit at
                 ' rate 1, gives Floor(2.5) = 2. An amount per unit or a unit rate of 0 makes
@@ -455,7 +455,7 @@ Public Class dBalances
         Dim mDTable As DataTable
         Try
             Dim mSelectString As String
-            If DBType = EnumClass.DataBaseTypeEnum.DBTypeOracle Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 ' Rows are ordered ascending, so this returns the opening balance of the
                 ' oldest row before pStartDate. DBNull or no row gives 0.
                 mSelectString = " SElect * From (select  OpeningBalance from Balances  Where Acno = " & pAcno & _
@@ -558,7 +558,7 @@ Public Class dBalances
             If pBrCode <> 0 Then
                 str = " and BranchCode = " & pBrCode
             End If
-            If DBType = EnumClass.DataBaseTypeEnum.DBTypeOracle Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 mSQLQuery = "select nvl((select nvl(openingbalance,0) from balances where acno=" & pAcno & str & " and trndate='" & pAsOn.ToString(SQLDATEFORMAT(False)) & "'),  nvl((select * from (select openingbalance from balances where acno=" & pAcno & str & " and trndate>'" & pAsOn.ToString(SQLDATEFORMAT(False)) & "' order by trndate)where rownum < 2), " & _
                         " (select openingbalance from accounts a where a.acno=" & pAcno & " and a.openingdate<>'" & pAsOn.ToString(SQLDATEFORMAT(False)) & "' ))) closingbalance from dual"
             Else

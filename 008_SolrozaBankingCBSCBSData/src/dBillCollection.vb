@@ -1,5 +1,5 @@
 Imports Solroza.Banking.CBS.BaseClasses
-Imports Solroza.Banking.CBS.CBSEnums
+Imports Solroza.Banking.CBS.Enums
 Public Class dBillCollection : Inherits DataCommon
     Protected Const gModuleName As String = "Solroza.Banking.CBS.CBSData.dBillCollection"
     Protected Const TableName As String = "BillCollection"

@@ -56,7 +56,7 @@ Public Class dBillsControl
         Try
             If dt.Rows.Count <> 0 Then
                 Select Case dbType
-                    Case EnumClass.DataBaseTypeEnum.Access
+                    Case EnumClass.DataBaseTypeEnum.MSACCESS
                         dt.Rows(0)("code") = GetNextAutoNo(TableName, "code")
                     Case EnumClass.DataBaseTypeEnum.Oracle
                         If dbType = EnumClass.DataBaseTypeEnum.Oracle Then

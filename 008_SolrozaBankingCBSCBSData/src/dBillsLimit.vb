@@ -155,14 +155,14 @@ Public Class dBillsLimit
 
         Try
 
-            If DBType = DataBaseTypeEnum.dbtSQLServer Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 strSQL = " Update " & TableName & " set BranchCode = b.BranchCode, Acno = b.Acno, limittype = b.limittype, sanctionlimit = b.sanctionlimit, usedlimit = b.usedlimit, sanctiondate = b.sanctiondate, renewaldate = b.renewaldate, supervisor = b.supervisor, operator = b.operator, isauthorised = b.isauthorised, Status = b.Status "
 
                 strSQL = strSQL & "  from " & TableName & " a, (select * from BillsLimitHistory b where acno = " & pAcno & " and LimitType = " & pLimitType & " and branchcode = " & pBranchCode & " and IsNull(status,0) <> 9) b "
 
                 strSQL = strSQL & " where a.acno = b.acno and a.limittype = b.limittype and a.branchcode = b.branchcode "
 
-            ElseIf DBType = DataBaseTypeEnum.dbtOracle Then
+            ElseIf DBType = DataBaseTypeEnum.ORACLE Then
 
                 strSQL = " Update BillsLimit a set( BranchCode, Acno , limittype , sanctionlimit, usedlimit , sanctiondate , renewaldate, supervisor , operator , isauthorised , Status) "
 
@@ -217,11 +217,11 @@ Public Class dBillsLimit
         Dim strSql As String = ""
         Try
 
-            If DBType = DataBaseTypeEnum.dbtSQLServer Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 ' Limit type 4 has no label here, so its Type comes back NULL.
                 strSql = "select Type = case limittype when 1 then 'Combined' when 2 then 'Cheque Purchase' when 3 then 'Local Cheque Purchase' when 5 then 'Bills Purchase' when 6 then 'Bills Discount' end,isnull(sanctionlimit,0) as sanctionlimit, isnull(usedlimit,0) as usedlimit,(isnull(sanctionlimit,0) - isnull(usedlimit,0)) as Balance From BillsLimit L, BranchMaster B where l.branchcode = b.code and IsNull(l.status,0) <> 9 and l.renewaldate >= b.workingdate and isAuthorised =  1 and acno = " & pAcno
 
-            ElseIf DBType = DataBaseTypeEnum.dbtOracle Then
+            ElseIf DBType = DataBaseTypeEnum.ORACLE Then
                 strSql = "select decode(limittype,1,'Combined',2,'Cheque Purchase' ,3,'Local Cheque Purchase',5,'Bills Purchase',6,'Bills Discount') As Type,nvl(sanctionlimit,0) as sanctionlimit, nvl(usedlimit,0) as usedlimit,(nvl(sanctionlimit,0) - nvl(usedlimit,0)) as Balance From BillsLimit L, BranchMaster B where l.branchcode = b.code and nvl(l.status,0) <> 9 and l.renewaldate >= b.workingdate and isAuthorised =  1 and acno = " & pAcno
             End If
 

@@ -73,7 +73,7 @@ Public Class dBimbMaster
         Dim dt As DataTable = Nothing
         Try
             Dim sSql As String
-            If DBType = DataBaseTypeEnum.dbtOracle Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
                 sSql = "SELECT BimbMaster.*,ltrim(rtrim(cast(Auto as varchar2(50)))) || '-' || cast(ltrim(rtrim(denomination*noofnotes)) as varchar2(50)) as Balance FROM BimbMaster WHERE UPPER(Currency) = '" & CurrencyCode.ToUpper.Replace("'", "''") _
                  & "' AND Denomination=" & Denomination & " AND " & GetIsNullForSQL() & "(Status,0) <> 9 "
             Else

@@ -475,7 +475,7 @@ Public Class dBlackListedCustomers
     Public Function InsertDataForBlackListCustomer(CustNo As Integer, FirstName As String, MiddleName As String, LastName As String, TrnDate As Date, pBranchcode As Integer, pOpr As Integer, pTerminalid As Integer, Optional strBlackListedRemarks As String = "") As Integer
         Dim strSQL As String
         Try
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.MsSQL Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 strSQL = "insert into BlackListByName (CustNo,FirstName,MiddleName,LastName,TrnDate,branchcode,opr,EntryNode,EntryTime,BlackListedRemarks) values(" & CustNo & ",'" & String.Concat(FirstName, "").Replace("'", "''") & "','" & String.Concat(MiddleName, "").Replace("'", "''") & "','" & String.Concat(LastName, "").Replace("'", "''") & "','" & GetDateStringForSQL(TrnDate) & "'," & CStr(pBranchcode) & "," & pOpr & "," & pTerminalid & ",getdate(),'" & strBlackListedRemarks.ToString.Trim.Replace("'", "''") & "')"
                 Return ExecuteQuery(strSQL)
             End If

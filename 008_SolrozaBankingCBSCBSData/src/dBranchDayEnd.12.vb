@@ -141,7 +141,7 @@ Partial Public Class dBranchDayEnd : Inherits DataCommon
             DropTableExist("GLPL" & Year(pWorkingDate), True)
             DropTableExist("BranchGLPL" & Year(pWorkingDate), True)
             'Taking backup of current year tables
-            If DBType = DataBaseTypeEnum.OracleDB Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
                 ' Oracle copies with CREATE TABLE ... AS SELECT and SQL Server with SELECT ...
                 ' INTO. Both build a table named after the four-digit year of pWorkingDate.
                 sSQLString = "Create Table GLPL" & Year(pWorkingDate) & _
@@ -157,7 +157,7 @@ Partial Public Class dBranchDayEnd : Inherits DataCommon
             ' the drops before them.
             lngCnt = ExecuteQuery(sSQLString, True, 180)
 
-            If DBType = DataBaseTypeEnum.OracleDB Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
                 sSQLString = "Create Table BranchGLPL" & Year(pWorkingDate) & _
                 " AS Select " & dbHelper.GetFieldNames("BranchGLPL") & _
                 " From BranchGLPL"
@@ -178,7 +178,7 @@ Partial Public Class dBranchDayEnd : Inherits DataCommon
 
             ' Create PL balances table (current year PL balance)
 
-            If DBType = DataBaseTypeEnum.OracleDB Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
                 ' Formatting with en-US fixes the month as an English abbreviation, such as
                 ' "05/Mar", whatever the machine culture is, so the cast parses the same way on
                 ' every client.
@@ -213,7 +213,7 @@ Partial Public Class dBranchDayEnd : Inherits DataCommon
             End If
 
             ' Now Update the closing with GL level..balances of PL accounts completely..
-            If DataBaseName = DataBaseTypeEnum.OracleDB Then
+            If DataBaseName = DataBaseTypeEnum.ORACLE Then
                 ' Closing balance is opening plus the sum of matching amounts with CrDr 1 to 3,
                 ' minus the sum with CrDr 4 to 6. Only authorised rows with Status 0, Type 1 to
                 ' 25, a non-zero amount and a FriTransIndicator below 2 count. For example,
@@ -279,7 +279,7 @@ Partial Public Class dBranchDayEnd : Inherits DataCommon
                 lngCnt = ExecuteQuery(sSQLString, True, 180)
             End If
 
-            If DBType = DataBaseTypeEnum.OracleDB Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
                 ' On Oracle the auto key comes from SEQ_YEARENDDATES. The SQL Server insert leaves
                 ' auto out and lets the database supply it.
                 intMaxAuto = GetNextSequenceValue("SEQ_YEARENDDATES")
@@ -346,7 +346,7 @@ Partial Public Class dBranchDayEnd : Inherits DataCommon
             DropTableExist("BranchGLPL" & Year(pWorkingDate), True)
 
             'Taking backup of current year tables
-            If DBType = DataBaseTypeEnum.OracleDB Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
                 ' PendingClg and DraftClg are written as zero, and ClearBalance takes the
                 ' snapshot's ClosingBalance. Only accounts that have a Balances row on pTrnDate
                 ' and a matching GLPL row are copied.
@@ -371,7 +371,7 @@ Partial Public Class dBranchDayEnd : Inherits DataCommon
 
             lngCnt = ExecuteQuery(sSQLString, True, 180)
 
-            If DBType = DataBaseTypeEnum.OracleDB Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
                 sSQLString = "Create Table BranchGLPL" & Year(pWorkingDate) & _
                 " AS Select B.BranchCode,B.AcNo,B.OpeningBalance,B.ClosingBalance, " & _
                 "BG.ContraAcNo,BG.AccountNature,BG.OffsiteBalance " & _
@@ -392,7 +392,7 @@ Partial Public Class dBranchDayEnd : Inherits DataCommon
             ' The PL table is dropped first so that a re-run for the same year can recreate it.
             DropTableExist(TableName, True)
 
-            If DBType = DataBaseTypeEnum.OracleDB Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
                 ' This reads the BranchGLPL backup built just above, not the live table, so it has
                 ' to run after that step. YearEndDate is pTrnDate.
                 sSQLString = "create table " & TableName & " as select " & _
@@ -414,7 +414,7 @@ Partial Public Class dBranchDayEnd : Inherits DataCommon
             lngCnt = ExecuteQuery(sSQLString, True, 180)
 
 
-            If DBType = DataBaseTypeEnum.OracleDB Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
                 intMaxAuto = GetNextSequenceValue("SEQ_YEARENDDATES")
 
                 ' WorkingDate records when the run happened, and YearEndDate records the past date
@@ -447,7 +447,7 @@ Partial Public Class dBranchDayEnd : Inherits DataCommon
             TableName = pDummyTbl
             DropTableExist(TableName, True)
 
-            If DBType = DataBaseTypeEnum.OracleDB Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
                 sSQLString = "create table " & TableName & _
                 " AS select bg.* from branchglpl bg,accounts a,remitbrparameters r " & _
                              "where bg.acno=a.acno and a.basetype=1 and a.actype=1" & _
@@ -469,7 +469,7 @@ Partial Public Class dBranchDayEnd : Inherits DataCommon
             ExecuteQuery(sSQLString, True, 180)
 
             ' Now Update the closing with GL level balances
-            If DBType = DataBaseTypeEnum.OracleDB Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
                 sSQLString = " update " & TableName & " set " & _
                              "closingbalance = closingbalance" & _
                              " + nvl((select nvl(sum(d.Amount), 0) from dailytransactions d " & _

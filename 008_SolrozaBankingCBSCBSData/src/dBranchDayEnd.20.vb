@@ -309,7 +309,7 @@ Partial Public Class dBranchDayEnd
                 ' The result rows come back through this output cursor.
                 lcOpCommand.Parameters.Add("io_cv1", OracleClient.OracleType.Cursor).Direction = ParameterDirection.Output
                 dtCustSignPhoto = OpenDataTableWithSP_Oracle(lsStoredProcName, lcOpCommand, 0)
-            ElseIf DBType = EnumClass.DataBaseTypeEnum.MSSQL Then
+            ElseIf DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 ' In VB, (4) means upper bound 4, so the array holds five parameters.
                 Dim lspPAram(4) As SqlClient.SqlParameter
                 lspPAram(0) = GetDBParameterWithoutCMD("@TemTable", DbType.String, strTableName, ParameterDirection.Input)

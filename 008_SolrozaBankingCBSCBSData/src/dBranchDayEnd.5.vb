@@ -17,7 +17,7 @@ Partial Public Class dBranchDayEnd
         Try
             ' Each database type gets its own SQL text because the null function (nvl or isnull)
             ' and the column alias syntax differ.
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.DBMSOracle Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
                 ' Cash on hand per currency is OpCash plus cash credits (CrDr 1) minus cash debits
                 ' (CrDr 4), where OpCash is the branch opening balance of the account type 1 GL
                 ' account for that currency times -1. For example, an opening balance of -5000
@@ -151,7 +151,7 @@ Partial Public Class dBranchDayEnd
                         & " group by dt.actype,a.accountname," _
                         & " a.glaccountnumber,ab.currencycode" _
                         & " order by dt.actype,ab.currencycode"
-                ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.DBMSOracle Then
+                ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
                     sSQL = "select a.accountname," _
                         & "(select nvl(count(d.amount),0) from dailytransactions d,accounts am " _
                         & "where d.vouchertype<>" & 1038 _
@@ -277,7 +277,7 @@ Partial Public Class dBranchDayEnd
                         & " group by dt.branchcode,dt.actype,a.accountname," _
                         & " a.glaccountnumber,ab.currencycode" _
                         & " order by dt.actype,ab.currencycode"
-                ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.DBMSOracle Then
+                ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
                     sSQL = "select a.accountname,(select nvl(count(d.amount),0) from dailytransactions d,accounts am " _
                         & "where d.vouchertype<>" & 1038 _
                         & " and UPPER(am.currencycode)=UPPER(ab.currencycode) and d.acno=am.acno and d.crdr = " _

@@ -100,7 +100,7 @@ Partial Public Class dBranchDayEnd
                 ' names of concurrent runs apart.
                 str = UZ.ToString.Replace("-", "").Substring(0, 8)
 
-                If DBType = DataBaseTypeEnum.SqlDBTypeServer Then
+                If DBType = DataBaseTypeEnum.SQLSERVER Then
                     ' The leading # makes this a SQL Server local temporary table, visible only to
                     ' this connection and dropped when it closes. The name is built as timestamp +
                     ' GUID part, for example #tmpSupple1503202409153012 followed by 8 hex
@@ -111,7 +111,7 @@ Partial Public Class dBranchDayEnd
                     ' explicitly in Finally.
                     tmpTableName = "tmpSupple" & str & Now.ToString("hhmmssff")
                 End If
-                If DBType = DataBaseTypeEnum.OracleDBType Then
+                If DBType = DataBaseTypeEnum.ORACLE Then
                     ' This copy takes every branch for the date. The branch limit is applied only
                     ' by BranchCodeStr in the final query.
                     ExecuteQuery("Create Table " & tmpTableName & " as Select " & dbHelper.GetFieldNames("DailyTransactions") & " From " & trnTableName & " where trndate='" & GetDateStringForSQL(pDate, False) & "'", True, 180)
@@ -188,7 +188,7 @@ Partial Public Class dBranchDayEnd
                 If mGenIntVoucher = 1 Then
                     VoucherType = VoucherType & " and d.Type not in (21,26) "
                 End If
-                If DBType = DataBaseTypeEnum.OracleDBType Then
+                If DBType = DataBaseTypeEnum.ORACLE Then
                     ' Crintvch through drchgtot count and total the system entries
                     ' (vouchertakenfrom 999) per account type and currency. Interest is types 3,
                     ' 21 and 26, and charges are type 15, for account types above 2, with merged
@@ -293,7 +293,7 @@ Partial Public Class dBranchDayEnd
             If Not rsR Is Nothing Then rsR = Nothing
             ' Oracle needs the copy dropped by name. On SQL Server, closing the connection removes
             ' the # table.
-            If DBType <> DataBaseTypeEnum.SqlDBTypeServer Then
+            If DBType <> DataBaseTypeEnum.SQLSERVER Then
                 DropTableExist(tmpTableName, True)
             Else
                 cnClose()

@@ -55,8 +55,8 @@ Public Class dCMSRequestMapping
             ' filter makes a second call on the same batch update nothing and return False.
             SQL = "Update CMSRequestMapping set Supervisor=" & pSpr & ",AuthoNode=" & _
                         pAuthoNode & ",Authorised=1, " & _
-                        "AuthoTime=" & IIf(DBType = EnumClass.DataBaseTypeEnum.MSSQL, "getdate()", _
-                                           "sysdate") & IIf(pAuthType = EnumClass.TransactionPassRejectEnum.RejectT, ",Status=9 ", _
+                        "AuthoTime=" & IIf(DBType = EnumClass.DataBaseTypeEnum.SQLSERVER, "getdate()", _
+                                           "sysdate") & IIf(pAuthType = EnumClass.TransactionPassRejectEnum.Reject, ",Status=9 ", _
                           " ") & " Where BatchId=" & pBatchId & " and (Authorised=0 or Authorised is null)"
             If ExecuteQuery(SQL, True, 180) > 0 Then
                 Return True

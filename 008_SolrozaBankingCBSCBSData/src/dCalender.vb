@@ -16,9 +16,9 @@ Public Class dCalender
         Try
             ' The date literal is built differently for each database. Only MSSQL and Oracle build
             ' a query.
-            If DBType = EnumClass.DataBaseTypeEnum.dbMSSQL Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 lsQuery = GetSelectQuery(TableName) & " Where Branchcode = " & pBranchCode & " And HolidayDate='" & pHolidayDate.ToString(SQLDATEFORMAT()) & "'"
-            ElseIf DBType = EnumClass.DataBaseTypeEnum.dbORACLE Then
+            ElseIf DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 lsQuery = GetSelectQuery(TableName) & " Where Branchcode = " & pBranchCode & " And HolidayDate='" & GetDateStringForSQL(pHolidayDate) & "'"
             End If
             Return OpenDataTable(lsQuery, TableName)
@@ -30,9 +30,9 @@ Public Class dCalender
     Public Function GetRecord(ByVal BranchCode As Integer, ByVal HolidayCode As Short, ByVal dtHolidayDate As DateTime, Optional ByRef sQuery As String = "") As DataTable
         Try
             If sQuery.Trim = "" Then
-                If DBType = EnumClass.DataBaseTypeEnum.dbMSSQL Then
+                If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     sQuery = GetSelectQuery(TableName) + " Where Branchcode = " & BranchCode & " And Holidaycode = " & HolidayCode & " And HolidayDate='" & dtHolidayDate.ToString(SQLDATEFORMAT()) & "'"
-                ElseIf DBType = EnumClass.DataBaseTypeEnum.dbORACLE Then
+                ElseIf DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                     sQuery = GetSelectQuery(TableName) + " Where Branchcode = " & BranchCode & " And Holidaycode = " & HolidayCode & " And HolidayDate='" & GetDateStringForSQL(dtHolidayDate) & "'"
                 End If
             End If
@@ -58,18 +58,18 @@ Public Class dCalender
         Try
             ' "9999" stands for all branches, so the count is taken without any branch filter.
             If pBranchList = "9999" Then
-                If DBType = EnumClass.DataBaseTypeEnum.dbMSSQL Then
+                If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     lsQuery = "select count(*) as Count from calender where holidaydate='" & GetDateStringForSQL(pHolidayDate) & "'"
-                ElseIf DBType = EnumClass.DataBaseTypeEnum.dbORACLE Then
+                ElseIf DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                     lsQuery = "select count(*) as Count from calender where holidaydate='" & pHolidayDate.ToString(SQLDATEFORMAT()) & "'"
                 End If
             Else
                 ' The list is rebuilt from parsed integers, so only digits and commas go into the
                 ' IN clause.
                 pBranchList = ToBranchCodeList(pBranchList)
-                If DBType = EnumClass.DataBaseTypeEnum.dbMSSQL Then
+                If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     lsQuery = "select count(*) as Count from calender where holidaydate='" & GetDateStringForSQL(pHolidayDate) & "' and branchcode in (" & pBranchList & ")"
-                ElseIf DBType = EnumClass.DataBaseTypeEnum.dbORACLE Then
+                ElseIf DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                     lsQuery = "select count(*) as Count from calender where holidaydate='" & pHolidayDate.ToString(SQLDATEFORMAT()) & "' and branchcode in (" & pBranchList & ")"
                 End If
             End If
@@ -92,7 +92,7 @@ Public Class dCalender
             ' Oracle has no TOP. The inner query sorts first and rownum is applied outside it,
             ' which yields the two earliest dates. The comparison is strictly later, so
             ' pWorkingDate itself is never returned.
-            If DBType = EnumClass.DataBaseTypeEnum.dbORACLE Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 lsQuery = "select * from (select holidaydate from calender " & _
                     "where branchcode=" & pBranchId & " and holidaytype=1 " & _
                     "and holidaydate>'" & GetDateStringForSQL(pWorkingDate) & "' " & _

@@ -178,7 +178,7 @@ Partial Public Class dCashTransfer
                             ' Only crdr codes below 4 are copied into tmptable.
                             ExecuteQuery("Create table tmptable as select * from CashTrnView where crdr < 4 " & _
                                      " and acno between " & pFAcno & " and " & pTAcno, True, 180)
-                        Case DataBaseTypeEnum.SQL
+                        Case DataBaseTypeEnum.SQLSERVER
                             ExecuteQuery("Select * into tmptable  from CashTrnView where crdr < 4 " & _
                                      " and acno between " & pFAcno & " and " & pTAcno, True, 180)
                             ' These indexes serve the repeated lookups by trndate, acno and

@@ -56,7 +56,7 @@ Public Class dCashierAccounts: Inherits DataCommon
     Public Function InsertUpdateRecord(ByRef dt As DataTable) As Boolean
 
         Try
-            If DBType = EnumClass.DataBaseTypeEnum.SYBASE Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 For Each dRow As DataRow In dt.Rows
                     ' On Sybase every row in dt, whatever its row state, gets its Auto value from
                     ' GetNextAutoNo before saving. Other database types keep whatever Auto the row

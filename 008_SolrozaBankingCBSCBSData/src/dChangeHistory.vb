@@ -654,7 +654,7 @@ Public Class dChangeHistory
             End If
 
 
-            If DBType = DEConstants.DataBaseTypeEnum.SQL Then
+            If DBType = DEConstants.DataBaseTypeEnum.SQLSERVER Then
 
                 strData.Append("select h.*, b.NAME,t.TABLENAME, u1.alphacode as OPRAlpha, u2.alphacode as SPRAlpha,tr.nodeaddress ")
                 If mShowSecondDate = True Then
@@ -1133,7 +1133,7 @@ Public Class dChangeHistory
             End If
 
             ' A DBType other than these two leaves sSql empty.
-            If Me.DBType = EnumClass.DataBaseTypeEnum.SQL Then
+            If Me.DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 ' Only unverified rows (VerifyStatus null or 0) of type-2 tables are listed. The
                 ' inner join to the catalogue removes other tables' history. Newest batch first.
                 sSql = " Select ch.Auto, ch.OldDesc, ch.NewDesc,ch.operator,ch.corrdate,ch.CorrsysDate,ch.BatchId,ch.FirstCode,ch.SecondCode,ch.acno,u.alphacode,tn.tablename,ch.EffectiveDate " & _

@@ -237,7 +237,7 @@ Public Class dChargesSubPattern
             Dim sSql As String
             ' Pattern and sub-pattern are joined into one column separated by '^', so "5" and "2"
             ' give "5^2". Oracle needs || for this, while the other branch uses +.
-            If DBType = EnumClass.DataBaseTypeEnum.Oracle8i Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 sSql = " Select distinct a.PatternNo || '^' || a.SubPatternNo as Pattern,a.Description , a.ApplyAmtType " & _
                                      " from ChargesSubPattern a, BranchMaster b, BrGradeAcTypeCharges c " & _
                                      " where b.branchgrade =  c.branchgrade " & _

@@ -83,7 +83,7 @@ Public Class dChequeBook
 
             Dim strSql As String
 
-            If DBType = DataBaseTypeEnum.OracleOLE Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
                 strSql = "select distinct(UPPER(chequealpha)) chequealpha from chequebook where acno=" & dblAcNo _
                     & " and indicator<>9 and authorised=1 order by chequealpha"
             Else
@@ -108,7 +108,7 @@ Public Class dChequeBook
                               & "issuedDate from chequebook where acno=" & dblAcNo _
                               & " and authorised=1 and indicator<>9")
 
-            If DBType = DataBaseTypeEnum.OracleOLE Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
                 sSql.Append(" and instr(paidind,'0') > 0 ")
             Else
                 sSql.Append(" and charindex('0',paidind) > 0 ")
@@ -182,7 +182,7 @@ Public Class dChequeBook
                 sSql.Append(" And (A.BranchCode=" & IIf(pBaseType = 1, 9999, pBranchId) & " OR A.BranchCode IN(SELECT " & GetIsNullForSQL() & "(Code,0) FROM BranchMaster WHERE ParentBranch=" & pBranchId & "))")
             End If
             If pShortAcno <> 0 Then
-                If DBType = DataBaseTypeEnum.OracleOLE Then
+                If DBType = DataBaseTypeEnum.ORACLE Then
                     sSql.Append(" and SUBSTR(a.acno,length(a.acno)-6+1,6) = " & pShortAcno)
                 Else
                     sSql.Append(" and right(A.Acno,6) = " & pShortAcno)
@@ -204,11 +204,11 @@ Public Class dChequeBook
         Dim strSql As String = ""
         Try
 
-            If DBType = DataBaseTypeEnum.OLE Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 strSql = " select acno,chequealpha,chequenumber,pages,usedPages, issuedDate,isNull(PaidInd,Replicate(0,pages))as PaidInd , pages as UnUsedCnt " & _
                 " from chequebook where acno= " & dblAcNo & _
                 " and authorised=1 and indicator<>9 order by pages,chequealpha,chequenumber"
-            ElseIf DBType = DataBaseTypeEnum.OracleOLE Then
+            ElseIf DBType = DataBaseTypeEnum.ORACLE Then
                 strSql = " select acno,chequealpha,chequenumber,pages,usedPages, issuedDate,nvl(PaidInd,Lpad('0',pages,'0'))as PaidInd , pages as UnUsedCnt " & _
                 " from chequebook where acno= " & dblAcNo & _
                 " and authorised=1 and indicator<>9 order by pages,chequealpha,chequenumber"
@@ -247,13 +247,13 @@ Public Class dChequeBook
         Dim strSql As String = ""
         Try
 
-            If DBType = DataBaseTypeEnum.OLE Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 strSql = " Select c.AcNo,c.ChequeAlpha,  p.Amount , p.PaidDate  " & _
                           " from ChequeBook c left outer join ChequePaid p  " & _
                           " on  c.ChequeNumber = p.ChequeNo and c.ChequeAlpha =p.ChequeAlpha " & _
                           "  where (" & lngChequeNo & " between c.ChequeNumber and c.ChequeNumber + c.Pages -1) " & _
                           " and c.Authorised=1 and c.BranchCode=" & lngBranchId
-            ElseIf DBType = DataBaseTypeEnum.OracleOLE Then
+            ElseIf DBType = DataBaseTypeEnum.ORACLE Then
                 strSql = " Select c.AcNo,c.ChequeAlpha, p.Amount , p.PaidDate" & _
                          " from ChequeBook c, ChequePaid p" & _
                         " where c.ChequeNumber = p.ChequeNo (+) and UPPER(c.ChequeAlpha) = UPPER(p.ChequeAlpha) (+)" & _
@@ -346,7 +346,7 @@ Public Class dChequeBook
         Try
             Dim sql As String
 
-            If DBType = DataBaseTypeEnum.OracleOLE Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
                 'mChqType = 0 ... For ChequeBook Issue Function
                 'mChqType = 1 ... For CheqeueBook Withdraw Function
                 If mChqtype = 0 Then
@@ -378,7 +378,7 @@ Public Class dChequeBook
 
             End If
 
-            If DBType = DataBaseTypeEnum.OracleOLE Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
                 sql = "update accountmaster set WithBalLimit = (select nvl(monthminbal,0) from accounts a,accountmaster am " & _
                                " where a.acno=" & pAcno & " and a.acno=am.acno and a.basetype in (2,3)) where acno=" & pAcno
                 ExecuteQuery(sql, True, 180)
@@ -404,7 +404,7 @@ Public Class dChequeBook
             sql = "Update AccountMaster set MonthMinBal=" & pNewWithBalLmt _
                      & ",WithBalLimit=" & pNewWithBalLmt & " where acno=" & pAcno
             ExecuteQuery(sql, True, 180)
-            If DBType = DataBaseTypeEnum.OracleOLE Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
                 sql = "Insert Into ChequebookWithdrawLog (auto,acno,DeletedDescr,opr,entrytime,entrynode) " & _
                         " values (SEQ_ChequebookWithdrawLog.NextVal," & pAcno & ",'" & Replace(pDeletedDescr, "'", "''") & "'," & _
                         pOpr & ",sysdate," & pEntryNode & ")"
@@ -482,7 +482,7 @@ Public Class dChequeBook
             RaiseEvent MarkChequePaidUtilityEventHandler(sMessage, mTrnCount, mCounter, lngAcNo)
 
             If pAcWise Then
-                If DBType = DataBaseTypeEnum.OracleOLE Then
+                If DBType = DataBaseTypeEnum.ORACLE Then
                     sSql = "UPDATE ChequeBook SET PaidInd = LPAD('0',Pages,'0') WHERE Pages > 0 " & _
                             "AND LENGTH(PaidInd) <> Pages and acno between " & pStAcNo & " and " & pEndAcNo
                     ExecuteQuery(sSql, False, 180)
@@ -501,7 +501,7 @@ Public Class dChequeBook
 
                 End If
             Else
-                If DBType = DataBaseTypeEnum.OracleOLE Then
+                If DBType = DataBaseTypeEnum.ORACLE Then
                     sSql = "UPDATE ChequeBook SET PaidInd = LPAD('0',Pages,'0') WHERE Pages > 0 " & _
                             "AND LENGTH(PaidInd) <> Pages"
                     ExecuteQuery(sSql, False, 180)
@@ -589,7 +589,7 @@ Public Class dChequeBook
                         mTransactionDate = rowCheque("TrnDate")
                         mAmount = rowCheque("Amount")
 
-                        If DBType = DataBaseTypeEnum.OracleOLE Then
+                        If DBType = DataBaseTypeEnum.ORACLE Then
                             sSql = "UPDATE CHEQUEBOOK SET " & _
                                    "PaidInd = SUBSTR(PaidInd,1," & mChequeNumber & " - ChequeNumber) || '1' || SUBSTR(PaidInd," & mChequeNumber & " - ChequeNumber + 2), " & _
                                    "UsedPages = NVL(UsedPages,0) + 1 " & _
@@ -672,7 +672,7 @@ Public Class dChequeBook
     Public Function GetRecordForStopPayTrn(ByRef BranchCode As Integer, ByRef AcNo As Double, ByRef ChequeNumber As Integer, Optional ByRef sQuery As String = "") As DataTable
         Try
             If sQuery.Trim = "" Then
-                If DBType = DataBaseTypeEnum.OracleOLE Then
+                If DBType = DataBaseTypeEnum.ORACLE Then
                     sQuery = "select substr(paidind," & ChequeNumber & " - chequenumber+1,1) as PidInd from chequebook where acno = " & AcNo & " and  " & ChequeNumber & "  between chequenumber and chequenumber + pages - 1 " & _
                               "  and substr(paidind," & ChequeNumber & " - chequenumber+1,1) ='2'  order by acno "
                 Else
@@ -725,7 +725,7 @@ Public Class dChequeBook
                 strOrderBy = " Desc"
             End If
 
-            If DBType = DataBaseTypeEnum.OracleOLE Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
                 sql = "Select ChequeAlpha, chequenumber, substr(PaidInd, " & pChequeNumber & " - ChequeNumber + 1,1 )" & _
                            " as Indicator, Pages from chequebook where acno=" & pAcNo & " AND " & pChequeNumber & _
                                         " BETWEEN ChequeNumber AND ChequeNumber + Pages - 1 Order By IssuedDate" & strOrderBy
@@ -876,7 +876,7 @@ Public Class dChequeBook
         Dim sbQuery As New System.Text.StringBuilder
         Try
             sbQuery.Append("Insert into ChequeBookRePrint values( ")
-            If DBType = DataBaseTypeEnum.OracleOLE Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
                 sbQuery.Append(GetNextSequenceValue("SEQ_CHEQUEBOOKREPRINT") & ",")
                 sbQuery.Append(branchCode & "," & acNo & ",'" & Replace(chequeAlpha, "'", "''") & "'," & chequeNumber & "," & pages & ",sysdate," & nodeId & "," & opr & ")")
             Else

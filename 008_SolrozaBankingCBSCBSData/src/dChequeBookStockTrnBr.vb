@@ -223,7 +223,7 @@ Public Class dChequeBookStockTrnBr
             End If
             'A007 Ends
 
-            If DBType = EnumClass.DataBaseTypeEnum.MicrosoftSQL Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
 
                 strSQL = "select distinct c.series,startpg=(select top 1 c1.startpage from chequebookstocktrnbr c1 where C1.Pages = c.Pages " & _
                  "And C1.Series = c.Series and c1.currencycode=c.currencycode and (c1.IslooseCheqBook Is Null Or c1.IsLooseCheqBook=0) " & _
@@ -712,7 +712,7 @@ Public Class dChequeBookStockTrnBr
         Dim strSubSQL As String = ""
         Try
 
-            If DBType = EnumClass.DataBaseTypeEnum.MicrosoftSQL Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
 
                 strSQL = "select distinct(series),startno=(select top 1 startpage from chequebookstocktrnbr c1 where c1.branchcode = c.branchcode and c1.status = c.status and c1.pages = c.pages and c1.series=c.series order by c1.series,c1.startpage) from chequebookstocktrnbr c where pages=" & intPages & " and branchcode=" & lgBranchId & " and status=0 and acno is null and custcode is null"
                 strSQL = strSQL & " order by c.series"

@@ -130,12 +130,12 @@ Public Class dChqBookTrfToHO
         Try
             ' The transfer rows are marked authorised first, then the branch stock rows that
             ' match on pages, series, start page and branch.
-            If intPassRej = Enums.EnumClass.TransactionPassRejectEnum.FullPass Then
+            If intPassRej = Enums.EnumClass.TransactionPassRejectEnum.Pass Then
                 strSql = "update ChqBookTrfToHO set authorised =1 ,spr =" & pSpr & ",authonode = " & pAuthonode _
                        & " where batchid = " & pBatchid
                 ExecuteQuery(strSql, True, 180)
                 Select Case DBType
-                    Case Enums.EnumClass.DataBaseTypeEnum.MS_SQL_Server
+                    Case Enums.EnumClass.DataBaseTypeEnum.SQLSERVER
                         ' Matching stock rows get status 9, which takes them out of
                         ' GetAvailableSeriesForIssue, since that only lists status 0 or null.
                         strSql = "update chequebookstocktrnbr set status = 9 " _
@@ -181,7 +181,7 @@ Public Class dChqBookTrfToHO
     Public Function updateForPassRejectForHOReturn(ByVal intPassRej As Enums.EnumClass.TransactionPassRejectEnum, ByVal pBatchid As Integer, ByVal pSpr As Integer, ByVal pAuthonode As Integer) As Boolean
         Dim strSql As String
         Try
-            If intPassRej = Enums.EnumClass.TransactionPassRejectEnum.FullPass Then
+            If intPassRej = Enums.EnumClass.TransactionPassRejectEnum.Pass Then
                 ' A received batch moves to status 5 and records the receiver in Recby, so it
                 ' no longer meets the status 1 filter of GetListForHoChqReceive.
                 strSql = "update ChqBookTrfToHO set status = 5,RecAuthorised = 1,Recby =" & pSpr _

@@ -107,9 +107,9 @@ Public Class dCities
         Try
             ' Only SQL Server builds the query inline. Oracle and every other type call
             ' City_GetList with the option passed as a TinyInt.
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLEDB Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
                 DT = RunSPReturnRS("City_GetList", New Object() {New Object() {"@Option", OleDb.OleDbType.TinyInt, 2, intListOpt}})
-            ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.SQLDB Then
+            ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 ' byCode returns Code alone. Any other option returns Code with trimmed Name,
                 ' ordered by name.
                 If intListOpt = Enums.EnumClass.myListOptions.byCode Then 'sql
@@ -134,7 +134,7 @@ Public Class dCities
             ' country to 'En-Us' exactly, so there the match depends on stored casing. Cities with
             ' no district still come back, but cities whose state or country does not join are
             ' dropped.
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLDB Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
 
                 cmd = " select  c.code ,c.Name ,s.Name  as StateName,s.code as statecode , c.PinCode,c.StdCode,co.Descr as countryname, d.Descr as DistrictName, co.Code as CountryCode," & _
                       " co.NameLocal as CountryNameLocal, s.NameLocal as StateNameLocal, c.NameLocal as CityNameLocal " & _

@@ -283,7 +283,7 @@ Partial Public Class dClearingTransactions
 
                 ' Micro-finance banks force e-mail on, but an empty or "@" address still switches
                 ' it off just below.
-                If iBankNature = enumBankNature.MicroFinance Then
+                If iBankNature = BankNatureEnum.MicroFinance Then
                     dtPostedClgTrns.Rows(i)("EmailAllowed") = 1
                     dtPostedClgTrns.Rows(i)("EmailAlert1") = 1
                 End If

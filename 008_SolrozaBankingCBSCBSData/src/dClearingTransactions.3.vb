@@ -172,7 +172,7 @@ Partial Public Class dClearingTransactions
                 ' BookingDate is text: DD/MON/YYYY on Oracle, and dd/mm/yyyy (style 103)
                 ' otherwise. Grouping and ordering still use the TrnDate column, so rows sort by
                 ' the actual date.
-                If DBType = EnumClass.DataBaseTypeEnum.msOracle Then
+                If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                     sSQL = "Select to_char(CT.TrnDate , 'DD/MON/YYYY')   As BookingDate,"
                 Else
                     sSQL = "Select convert(char(10),CT.TrnDate,103)     As BookingDate,"
@@ -181,7 +181,7 @@ Partial Public Class dClearingTransactions
                 sSQL &= " And CT.BranchCode In (" & pBranchList & ")"
 
             Else
-                If DBType = EnumClass.DataBaseTypeEnum.msOracle Then
+                If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                     sSQL = "Select to_char(CT.TrnDate , 'DD/MON/YYYY')   As BookingDate,"
                 Else
                     sSQL = "Select convert(char(10),CT.TrnDate,103)     As BookingDate,"

@@ -138,7 +138,7 @@ Partial Public Class dClearingTransactions
         Dim sb As New StringBuilder
 
         Try
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.OracleDBType Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
                 If intClgTp = 6 Then
                     sb.Append("select c.trndate,NVL(sum(c.amount),0) as totamt, max(c2.Auto) AS strecno, max(l2.Auto  ) AS endrecno, count(*) as totalchqs from clearingtransactions c  , " _
                                & " ((select  c1.auto,c1.trndate from clearingtransactions c1 where NVL(c1.Status,0) = 0 And c1.Authorised = 1 and c1.branchcode=" & lgBranchId & _

@@ -2,7 +2,7 @@ Imports System.Data
 Imports System.Data.SqlClient
 Imports System.Data.OracleClient
 Imports System.Transactions
-Imports Solroza.Banking.CBS.CBSEnums
+Imports Solroza.Banking.CBS.Enums
 ''' <summary>
 ''' Data access for inward dispatches held in CommBranchInWard. Each row is keyed by the numeric
 ''' Auto column.

@@ -2,7 +2,7 @@ Imports System.Data
 Imports System.Data.SqlClient
 Imports System.Data.OracleClient
 Imports System.Transactions
-Imports Solroza.Banking.CBS.CBSEnums
+Imports Solroza.Banking.CBS.Enums
 ''' <summary>
 ''' Data access for customer issues of commemorative notes. A Status of 9 marks a row as
 ''' deleted.

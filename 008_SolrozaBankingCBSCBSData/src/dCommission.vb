@@ -59,7 +59,7 @@ Public Class dCommission
         Try
             ' Both branches cast the amount columns to two decimal places. Only the Oracle branch
             ' matches ChgType without regard to case; both branches compare PaternName exactly.
-            If DBType = EnumClass.DataBaseTypeEnum.eDBOracle Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 sQuery = "SELECT  Auto, ChargesID, ChgType, PaternCode, PaternName, Slab, CAST(FromRS AS NUMERIC(19,2)) AS FromRS, CAST(ToRS AS NUMERIC(19,2)) AS ToRS, "
                 sQuery += "CAST(Flat AS NUMERIC(19,2)) AS Flat, CAST(Base AS NUMERIC(19,2)) AS Base, CAST(Minimum AS NUMERIC(19,2)) AS Minimum, "
                 sQuery += "CAST(PartOf AS NUMERIC(19,2)) AS PartOf, CAST(Charge AS NUMERIC(19,2)) AS Charge, CAST(Percentage AS NUMERIC(19,2)) AS Percentage, "

@@ -29,7 +29,7 @@ Public Class dConsortiumMeetingDtl
     Public Function InsertUpdateRecord(ByRef dt As DataTable) As Boolean
         Dim iAuto As Integer
         Try
-            If DBType = EnumClass.DataBaseTypeEnum.eDBOracle Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 ' Auto numbers are assigned here only on Oracle. On other databases, new rows are
                 ' saved with whatever Auto they already hold.
                 iAuto = GetNextAutoNo(TableName)

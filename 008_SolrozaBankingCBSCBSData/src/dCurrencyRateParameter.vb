@@ -1,6 +1,6 @@
 Imports System.Data
 Imports System.Data.OracleClient
-Imports Solroza.Banking.CBS.iCBSEnum
+Imports Solroza.Banking.CBS.Enums
 
 
 Public Class dCurrencyRateParameter

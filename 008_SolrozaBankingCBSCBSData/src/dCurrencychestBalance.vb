@@ -89,7 +89,7 @@ Public Class dCurrencyChestBalance : Inherits DataCommon
             Var = "TmpCurrencyChest" & Trim(Str(pTerminalId))
             ' Both branches must create the same column names, because the loop below writes
             ' into them by name.
-            If DBType = EnumClass.DataBaseTypeEnum.DBTypeORACLE Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 sCreate = " CREATE TABLE [" & Var & "]  " & _
                             " (OpeningBalanceTot NUMBER(19,4) ,Op2 NUMBER(19,4),Op5 NUMBER(19,4),Op10 NUMBER(19,4),op20 NUMBER(19,4),  " & _
                             "p50 Number(19,4),p100 Number(19,4),p500 Number(19,4),p1000 Number(19,4),pTotaPie Number(19,4),pTotalValue Number(19,4),  " & _
@@ -141,7 +141,7 @@ Public Class dCurrencyChestBalance : Inherits DataCommon
             ' Every UNION ALL branch has to give each column a compatible type. Oracle
             ' placeholders for the denomination columns are built with to_char(0), while the
             ' other database types use 0.
-            If DBType = EnumClass.DataBaseTypeEnum.DBTypeORACLE Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 ' There are two branches for each of the four flows. One is an overall sum
                 ' with no GROUP BY, and its HAVING drops that single row when the sum is 0, so
                 ' a day with no transactions for the flow yields no row at all. The other

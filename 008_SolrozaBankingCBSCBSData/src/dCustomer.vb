@@ -104,7 +104,7 @@ Public Class dCustomer
         Dim lSQL As String
         Try
 
-            If Me.DBType = Enums.EnumClass.DataBaseTypeEnum.SQLNCLI Then
+            If Me.DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 Return RunSPReturnRS("Customer_GetList", {New Object() {New Object() {"@Option", OleDb.OleDbType.TinyInt, 2, intListOpt}}, New Object() {New Object() {"@BrCode", OleDb.OleDbType.Integer, 4, BranchCode}}, New Object() {New Object() {"@NamePattern", OleDb.OleDbType.VarChar, 10, Name}}})
             Else
                 If intListOpt = Enums.EnumClass.myListOptions.List_By_CustomerCode Then
@@ -1485,7 +1485,7 @@ Public Class dCustomer
         Try
             ' Every DBType other than SQLNCLI takes the nvl form. Only Staff = 1 counts, and a
             ' missing customer gives False.
-            If Me.DBType = Enums.EnumClass.DataBaseTypeEnum.SQLNCLI Then
+            If Me.DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 strSQL.Append("select isnull(Staff,0) as Staff from customer where code=" & lngCustomercode)
             Else
                 strSQL.Append("select nvl(Staff,0) as Staff from customer where code=" & lngCustomercode)
@@ -1511,7 +1511,7 @@ Public Class dCustomer
     Public Function IsPEP(ByVal pCustId As Integer) As Boolean
         Dim oResult As Object
         Try
-            If Me.DBType = Enums.EnumClass.DataBaseTypeEnum.SQLNCLI Then
+            If Me.DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 oResult = Me.ExecuteScalar("select isnull(PEP,0) as PEP from customer where code=" & pCustId, True)
             Else
                 oResult = Me.ExecuteScalar("select nvl(PEP,0) as PEP from customer where code=" & pCustId, True)
@@ -1569,7 +1569,7 @@ Public Class dCustomer
     Public Function IsCustomerAuthorised(ByVal pCustId As Integer) As Boolean
         Dim oResult As Object
         Try
-            If Me.DBType = Enums.EnumClass.DataBaseTypeEnum.SQLNCLI Then
+            If Me.DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 oResult = Me.ExecuteScalar("select isnull(authorised,0) as Autho from customer where code=" & pCustId, True)
             Else
                 oResult = Me.ExecuteScalar("select nvl(authorised,0) as Autho from customer where code=" & pCustId, True)
@@ -1822,7 +1822,7 @@ Public Class dCustomer
         Dim pExportDate As String = ""
         Dim strSql As String
         Try
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLNCLI Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 pExportDate = "'" & CDate(pExpDate).ToString("dd/MMM/yyyy HH:mm:ss") & "'"
             ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
 
@@ -1846,7 +1846,7 @@ Public Class dCustomer
         Dim pExportDate As String = ""
         Dim strSql As String
         Try
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLNCLI Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 pExportDate = "'" & CDate(pExpDate).ToString("dd/MMM/yyyy HH:mm:ss") & "'"
             ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
 

@@ -83,31 +83,31 @@ Partial Public Class dCustomerAlerts
                         'No Customer level Parameter
                         rsAccounts.Rows(llngListNo).Item("EmailAlert1") = rsAccounts.Rows(llngListNo).Item("EmailAlert2")
                     End If
-                    If Val(rsAccounts.Rows(llngListNo).Item("isLive1").ToString) = CInt(YesNo.No) Then 'Msg Parameter not live & MsgAlert Status not live
+                    If Val(rsAccounts.Rows(llngListNo).Item("isLive1").ToString) = CInt(YesNoEnum.No) Then 'Msg Parameter not live & MsgAlert Status not live
                         GoTo NextRow
                     End If
                     'Make Email Allowed = 1 and Email Alert = 1 for PL as EmailAllowed is turned off as nobody enlisted email id at Customer level
                     If mBankNature = BankNatureEnum.PL Then
                         ' This forces email on, but the next check still turns it off when the
                         ' address is blank or only "@".
-                        rsAccounts.Rows(llngListNo).Item("EmailAllowed") = CInt(YesNo.Yes)
-                        rsAccounts.Rows(llngListNo).Item("EmailAlert1") = CInt(YesNo.Yes)
+                        rsAccounts.Rows(llngListNo).Item("EmailAllowed") = CInt(YesNoEnum.Yes)
+                        rsAccounts.Rows(llngListNo).Item("EmailAlert1") = CInt(YesNoEnum.Yes)
                     End If
 
                     'Email Alert & Allow from
-                    If Val(rsAccounts.Rows(llngListNo).Item("EmailAllowed").ToString) = CInt(YesNo.No) Or _
+                    If Val(rsAccounts.Rows(llngListNo).Item("EmailAllowed").ToString) = CInt(YesNoEnum.No) Or _
                        (rsAccounts.Rows(llngListNo).Item("EmailID").ToString.Trim.Length = 0 Or rsAccounts.Rows(llngListNo).Item("EmailID").ToString.Trim = "@") Then 'OR Customer does not allow Email Or Email id blank
-                        rsAccounts.Rows(llngListNo).Item("EmailAlert1") = CInt(YesNo.No)
+                        rsAccounts.Rows(llngListNo).Item("EmailAlert1") = CInt(YesNoEnum.No)
                     End If
                     ' A null cell number or provider from the subquery reads as an empty string
                     ' here. That turns mobile delivery off even if the customer allows it.
-                    If Val(rsAccounts.Rows(llngListNo).Item("CellNo").ToString) = CInt(YesNo.No) OrElse Val(rsAccounts.Rows(llngListNo).Item("ProviderId").ToString) = CInt(YesNo.No) Then 'Customer does not have Cell No Or Does Not have ProviderId
-                        rsAccounts.Rows(llngListNo).Item("wapallowed") = CInt(YesNo.No) 'or Customer does not alllow wap alert
+                    If Val(rsAccounts.Rows(llngListNo).Item("CellNo").ToString) = CInt(YesNoEnum.No) OrElse Val(rsAccounts.Rows(llngListNo).Item("ProviderId").ToString) = CInt(YesNoEnum.No) Then 'Customer does not have Cell No Or Does Not have ProviderId
+                        rsAccounts.Rows(llngListNo).Item("wapallowed") = CInt(YesNoEnum.No) 'or Customer does not alllow wap alert
                     End If
                     ' Skipped accounts do not stamp LastExecutedUpto. If no account of a type and
                     ' currency gets an alert, that setting stays unstamped and is selected again
                     ' on a rerun.
-                    If Val(rsAccounts.Rows(llngListNo).Item("wapallowed").ToString) <> CInt(YesNo.Yes) And Val(rsAccounts.Rows(llngListNo).Item("EmailAlert1").ToString) <> CInt(YesNo.Yes) Then 'Customer does not want wap or Email
+                    If Val(rsAccounts.Rows(llngListNo).Item("wapallowed").ToString) <> CInt(YesNoEnum.Yes) And Val(rsAccounts.Rows(llngListNo).Item("EmailAlert1").ToString) <> CInt(YesNoEnum.Yes) Then 'Customer does not want wap or Email
                         GoTo NextRow
                     End If
 
@@ -136,10 +136,10 @@ Partial Public Class dCustomerAlerts
                     End If
                     ' This reflects wapallowed after the cell number and provider check, not the
                     ' raw customer flag.
-                    If Val(rsAccounts.Rows(llngListNo).Item("wapallowed").ToString) = YesNo.Yes Then
-                        lobjRow.Item("MobileAlert") = CInt(YesNo.Yes)
+                    If Val(rsAccounts.Rows(llngListNo).Item("wapallowed").ToString) = YesNoEnum.Yes Then
+                        lobjRow.Item("MobileAlert") = CInt(YesNoEnum.Yes)
                     Else
-                        lobjRow.Item("MobileAlert") = CInt(YesNo.No)
+                        lobjRow.Item("MobileAlert") = CInt(YesNoEnum.No)
                     End If
                     lobjRow.Item("Priority") = CInt(Priority.Low)
                     lobjRow.Item("ProviderID") = rsAccounts.Rows(llngListNo).Item("ProviderId")
@@ -147,12 +147,12 @@ Partial Public Class dCustomerAlerts
                     lobjRow.Item("NodeID") = pNode
                     lobjRow.Item("UserID") = pOpr
                     lobjRow.Item("AlertType") = AlertType.DailyBalanceMessage
-                    If Val(rsAccounts.Rows(llngListNo).Item("EmailAlert1").ToString) = YesNo.Yes Then
+                    If Val(rsAccounts.Rows(llngListNo).Item("EmailAlert1").ToString) = YesNoEnum.Yes Then
                         lobjRow.Item("Email") = rsAccounts.Rows(llngListNo).Item("EmailID")
-                        lobjRow.Item("EmailAlert") = CInt(YesNo.Yes)
+                        lobjRow.Item("EmailAlert") = CInt(YesNoEnum.Yes)
                         lobjRow.Item("EmailSubject") = "Daily Balance " & rsAccounts.Rows(llngListNo).Item("AcNo") & " " & mvarBankShortName
                     Else
-                        lobjRow.Item("EmailAlert") = CInt(YesNo.No)
+                        lobjRow.Item("EmailAlert") = CInt(YesNoEnum.No)
                     End If
                     rsAlerts.Rows.Add(lobjRow)
 
@@ -255,29 +255,29 @@ NextRow:
                         'No Customer level Parameter
                         rsAccounts.Rows(llngListNo).Item("EmailAlert1") = rsAccounts.Rows(llngListNo).Item("EmailAlert2")
                     End If
-                    If Val(rsAccounts.Rows(llngListNo).Item("isLive1").ToString) = CInt(YesNo.No) Then 'Msg Parameter not live & MsgAlert Status not live
+                    If Val(rsAccounts.Rows(llngListNo).Item("isLive1").ToString) = CInt(YesNoEnum.No) Then 'Msg Parameter not live & MsgAlert Status not live
                         GoTo NextRow
                     End If
                     'Make Email Allowed = 1 and Email Alert = 1 for PL as EmailAllowed is turned off as nobody enlisted email id at Customer level
                     If mBankNature = BankNatureEnum.PL Then
                         ' Email is forced on here as well, and it is still cleared below for a
                         ' blank or "@" address.
-                        rsAccounts.Rows(llngListNo).Item("EmailAllowed") = CInt(YesNo.Yes)
-                        rsAccounts.Rows(llngListNo).Item("EmailAlert1") = CInt(YesNo.Yes)
+                        rsAccounts.Rows(llngListNo).Item("EmailAllowed") = CInt(YesNoEnum.Yes)
+                        rsAccounts.Rows(llngListNo).Item("EmailAlert1") = CInt(YesNoEnum.Yes)
                     End If
                     'Email Alert & Allow from
-                    If Val(rsAccounts.Rows(llngListNo).Item("EmailAllowed").ToString) = CInt(YesNo.No) Or _
+                    If Val(rsAccounts.Rows(llngListNo).Item("EmailAllowed").ToString) = CInt(YesNoEnum.No) Or _
                            (rsAccounts.Rows(llngListNo).Item("EmailID").ToString.Trim.Length = 0 Or rsAccounts.Rows(llngListNo).Item("EmailID").ToString.Trim = "@") Then 'OR Customer does not allow Email Or Email id blank Or Does Not Exists
-                        rsAccounts.Rows(llngListNo).Item("EmailAlert1") = CInt(YesNo.No)
+                        rsAccounts.Rows(llngListNo).Item("EmailAlert1") = CInt(YesNoEnum.No)
                     End If
                     ' A null cell number or provider reads as an empty string, which turns mobile
                     ' delivery off.
-                    If Val(rsAccounts.Rows(llngListNo).Item("CellNo").ToString) = CInt(YesNo.No) OrElse Val(rsAccounts.Rows(llngListNo).Item("ProviderId").ToString) = CInt(YesNo.No) Then 'Customer does not have Cell No Or Does Not have ProviderId
-                        rsAccounts.Rows(llngListNo).Item("wapallowed") = CInt(YesNo.No) 'or Customer does not alllow wap alert
+                    If Val(rsAccounts.Rows(llngListNo).Item("CellNo").ToString) = CInt(YesNoEnum.No) OrElse Val(rsAccounts.Rows(llngListNo).Item("ProviderId").ToString) = CInt(YesNoEnum.No) Then 'Customer does not have Cell No Or Does Not have ProviderId
+                        rsAccounts.Rows(llngListNo).Item("wapallowed") = CInt(YesNoEnum.No) 'or Customer does not alllow wap alert
                     End If
                     ' Accounts skipped here leave their type and currency unstamped, so those are
                     ' picked up again on a rerun for the same date.
-                    If Val(rsAccounts.Rows(llngListNo).Item("wapallowed").ToString) <> CInt(YesNo.Yes) And Val(rsAccounts.Rows(llngListNo).Item("EmailAlert1").ToString) <> CInt(YesNo.Yes) Then 'Customer does not want wap or Email
+                    If Val(rsAccounts.Rows(llngListNo).Item("wapallowed").ToString) <> CInt(YesNoEnum.Yes) And Val(rsAccounts.Rows(llngListNo).Item("EmailAlert1").ToString) <> CInt(YesNoEnum.Yes) Then 'Customer does not want wap or Email
                         GoTo NextRow
                     End If
 
@@ -300,10 +300,10 @@ NextRow:
                     If lobjRow.Item("Message").ToString.Trim = "" Then
                         lobjRow.Item("Message") = "Balance in a/c " & rsAccounts.Rows(llngListNo).Item("Acno") & " is Over due by " & rsAccounts.Rows(llngListNo).Item("CurrencyCode") & " " & Math.Abs(Val(rsAccounts.Rows(llngListNo).Item("currentbd") & "")).ToString("0.00")
                     End If
-                    If Val(rsAccounts.Rows(llngListNo).Item("wapallowed").ToString) = YesNo.Yes Then
-                        lobjRow.Item("MobileAlert") = CInt(YesNo.Yes)
+                    If Val(rsAccounts.Rows(llngListNo).Item("wapallowed").ToString) = YesNoEnum.Yes Then
+                        lobjRow.Item("MobileAlert") = CInt(YesNoEnum.Yes)
                     Else
-                        lobjRow.Item("MobileAlert") = CInt(YesNo.No)
+                        lobjRow.Item("MobileAlert") = CInt(YesNoEnum.No)
                     End If
                     lobjRow.Item("Priority") = CInt(Priority.Low)
                     lobjRow.Item("ProviderID") = rsAccounts.Rows(llngListNo).Item("ProviderId")
@@ -311,12 +311,12 @@ NextRow:
                     lobjRow.Item("NodeID") = pNode
                     lobjRow.Item("UserID") = pOpr
                     lobjRow.Item("AlertType") = AlertType.AdvanceOverDueAmtCA
-                    If Val(rsAccounts.Rows(llngListNo).Item("EmailAlert1").ToString) = YesNo.Yes Then
+                    If Val(rsAccounts.Rows(llngListNo).Item("EmailAlert1").ToString) = YesNoEnum.Yes Then
                         lobjRow.Item("Email") = rsAccounts.Rows(llngListNo).Item("EmailID")
-                        lobjRow.Item("EmailAlert") = CInt(YesNo.Yes)
+                        lobjRow.Item("EmailAlert") = CInt(YesNoEnum.Yes)
                         lobjRow.Item("EmailSubject") = "Balance Over Due " & rsAccounts.Rows(llngListNo).Item("AcNo") & " " & mvarBankShortName
                     Else
-                        lobjRow.Item("EmailAlert") = CInt(YesNo.No)
+                        lobjRow.Item("EmailAlert") = CInt(YesNoEnum.No)
                     End If
                     rsAlerts.Rows.Add(lobjRow)
 

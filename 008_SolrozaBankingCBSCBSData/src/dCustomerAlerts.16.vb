@@ -36,10 +36,10 @@ Partial Public Class dCustomerAlerts : Inherits DataCommon
                     "cuap.EmailAlert as EmailAlert1,cap.EmailAlert as EmailAlert2 " & _
                 "FROM CustCellDetails cd, Customer C " & _
                 " left outer join CustomerAlertParameters cuap on c.Code=cuap.CustId and cuap.AlertCode=" & _
-                    Enums.AlertType.Welcome_Message & _
+                    Enums.EnumClass.AlertType.Welcome_Message & _
                 " left outer join CustTypeAlertParameters cap on c.BaseType=cap.CustomerBaseType " & _
                     "and c.CustomerType=cap.CustomerType and cap.AlertCode=" & _
-                    Enums.AlertType.Welcome_Message & _
+                    Enums.EnumClass.AlertType.Welcome_Message & _
                 " WHERE cd.CustId=C.Code" & _
                     " And c.CODE = " & pCustNo & _
                     " and cd.CellNo like '%" & CStr(pCellNo & "").Trim.Replace("'", "''") & "%'" & _
@@ -60,7 +60,7 @@ Partial Public Class dCustomerAlerts : Inherits DataCommon
             ' alert is queued.
             If Val(dtCustMst.Rows(0).Item("isLive1").ToString) = 0 Then Exit Sub
             ' Cooperative banks force e-mail on whatever the stored flags say.
-            If mBankNature = Enums.BankNature.Cooperative Then
+            If mBankNature = Enums.EnumClass.BankNature.Cooperative Then
                 dtCustMst.Rows(0).Item("EmailAllowed") = 1
                 dtCustMst.Rows(0).Item("EmailAlert1") = 1
             End If
@@ -83,7 +83,7 @@ Partial Public Class dCustomerAlerts : Inherits DataCommon
             mval.Add("InstitutionName", Rs.ClientName1)
             mval.Add("CustNo", dtCustMst.Rows(0).Item("CustId").ToString)
             ' The & "" turns a Nothing result into "", so the empty check below covers both.
-            drMst.Item("Message") = GetPushSMSString(Enums.AlertType.Welcome_Message, mval, Val(dtCustMst.Rows(0).Item("LangCode").ToString)) & ""
+            drMst.Item("Message") = GetPushSMSString(Enums.EnumClass.AlertType.Welcome_Message, mval, Val(dtCustMst.Rows(0).Item("LangCode").ToString)) & ""
             mval.Clear()
             mval = Nothing
             ' Built-in wording used when no template exists for this alert type and language.
@@ -96,7 +96,7 @@ Partial Public Class dCustomerAlerts : Inherits DataCommon
             drMst.Item("EntryDate") = pEntryDate
             drMst.Item("NodeID") = pEntryNode
             drMst.Item("UserId") = pOpr
-            drMst.Item("AlertType") = CType(Enums.AlertType.Welcome_Message, Enums.AlertType)
+            drMst.Item("AlertType") = CType(Enums.EnumClass.AlertType.Welcome_Message, Enums.AlertType)
             If Val(dtCustMst.Rows(0).Item("EmailAlert1").ToString) = 1 Then
                 drMst.Item("Email") = dtCustMst.Rows(0).Item("EmailID")
                 drMst.Item("EmailAlert") = 1
@@ -175,14 +175,14 @@ Partial Public Class dCustomerAlerts : Inherits DataCommon
                             "cpOrg.IsLive IsLive2,cpOrg.EmailAlert EmailAlert2  " &
                           "From Customer Cu " & _
                           "Left Outer Join customeralertparameters cuap " & _
-                            "on cu.code=cuap.custid and cuap.AlertCode=" & Enums.AlertType.ATM_Welcome_Message & ", " & _
+                            "on cu.code=cuap.custid and cuap.AlertCode=" & Enums.EnumClass.AlertType.ATM_Welcome_Message & ", " & _
                             "CustTypeAlertParameters cpOrg  " & _
                           "WHERE " & _
                                GetIsNullForSQL() & "(Cu.Status,0) <> " & CustStatus.Delete & " and Cu.Authorised=0  and " & GetIsNullForSQL() & "(cu.Death,0)=0 " & _
                            " and Cu.Code=" & pCustNo & _
                            " and cu.basetype=cpOrg.CustomerBaseType" &
                             " and cu.Customertype=cpOrg.CustomerType" &
-                            " and cpOrg.AlertCode=" & Enums.AlertType.ATM_Welcome_Message)
+                            " and cpOrg.AlertCode=" & Enums.EnumClass.AlertType.ATM_Welcome_Message)
 
             dtCustMst = OpenDataTable(sqlst.ToString, "", True)
             If dtCustMst.Rows.Count = 0 Then Exit Sub
@@ -194,7 +194,7 @@ Partial Public Class dCustomerAlerts : Inherits DataCommon
                 If dtCustMst.Rows(i).IsNull("Code1") = True Then dtCustMst.Rows(i).Item("EmailAlert1") = dtCustMst.Rows(i).Item("EmailAlert2")
 
                 If Val(dtCustMst.Rows(i).Item("isLive1").ToString) = 0 Then Continue For
-                If mBankNature = Enums.BankNature.Cooperative Then
+                If mBankNature = Enums.EnumClass.BankNature.Cooperative Then
                     dtCustMst.Rows(i).Item("EmailAllowed") = 1
                     dtCustMst.Rows(i).Item("EmailAlert1") = 1
                 End If
@@ -219,7 +219,7 @@ Partial Public Class dCustomerAlerts : Inherits DataCommon
                 mval.Add("AcNo", CStr(pAcNo))
                 ' ShortAcNo is the last six digits. For example, 1002003004005 gives "004005".
                 mval.Add("ShortAcNo", Right(pAcNo.ToString, 6))
-                drMst.Item("Message") = GetPushSMSString(Enums.AlertType.ATM_Welcome_Message, mval, Val(dtCustMst.Rows(i).Item("LangCode").ToString)) & ""
+                drMst.Item("Message") = GetPushSMSString(Enums.EnumClass.AlertType.ATM_Welcome_Message, mval, Val(dtCustMst.Rows(i).Item("LangCode").ToString)) & ""
                 mval.Clear()
                 mval = Nothing
                 ' Fallback wording when no template applies; it repeats the masked last four card
@@ -234,7 +234,7 @@ Partial Public Class dCustomerAlerts : Inherits DataCommon
                 drMst.Item("EntryDate") = dWorkingDate
                 drMst.Item("NodeID") = pNode
                 drMst.Item("UserID") = pOpr
-                drMst.Item("AlertType") = CType(Enums.AlertType.ATM_Welcome_Message, Enums.AlertType)
+                drMst.Item("AlertType") = CType(Enums.EnumClass.AlertType.ATM_Welcome_Message, Enums.AlertType)
                 If Val(dtCustMst.Rows(i).Item("EmailAlert1").ToString) = 1 Then
                     drMst.Item("Email") = dtCustMst.Rows(i).Item("EmailID")
                     drMst.Item("EmailAlert") = 1
@@ -333,7 +333,7 @@ Partial Public Class dCustomerAlerts : Inherits DataCommon
             drMst.Item("EntryDate") = dWorkingDate
             drMst.Item("NodeID") = pNode
             drMst.Item("UserID") = pOpr
-            drMst.Item("AlertType") = CType(Enums.AlertType.Email_Alert_Activation, Enums.AlertType)
+            drMst.Item("AlertType") = CType(Enums.EnumClass.AlertType.Email_Alert_Activation, Enums.AlertType)
             drMst.Item("Email") = dtCustMst.Rows(0).Item("EmailID")
             drMst.Item("EmailAlert") = 1
             drMst.Item("EmailSubject") = "Email Alert Activation " & mvarBankShortName

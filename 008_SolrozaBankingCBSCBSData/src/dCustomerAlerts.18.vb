@@ -59,7 +59,7 @@ Partial Public Class dCustomerAlerts
 
                     ' For this bank nature email is forced on whatever the customer flag says, but
                     ' the blank-address check below can still turn it off.
-                    If mBankNature = enumBankNature.JuspayPayGate Then
+                    If mBankNature = BankNatureEnum.JuspayPayGate Then
                         dt.Rows(j)("EmailAllowed") = 1
                         dt.Rows(j)("EmailAlert1") = 1
                     End If
@@ -210,7 +210,7 @@ Partial Public Class dCustomerAlerts
                 If dt.Rows(j).IsNull("AcNo1") Then dt.Rows(j)("EmailAlert1") = dt.Rows(j)("EmailAlert2")
 
                 If Val(dt.Rows(j)("isLive1").ToString) <> 0 Then
-                    If mBankNature = enumBankNature.JuspayPayGate Then
+                    If mBankNature = BankNatureEnum.JuspayPayGate Then
                         dt.Rows(j)("EmailAllowed") = 1
                         dt.Rows(j)("EmailAlert1") = 1
                     End If

@@ -1,5 +1,5 @@
 Imports System.Text
-Imports iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports Solroza.Banking.CBS.Enums
 Imports Solroza.Banking.CBS.Enums.EnumClass
 
@@ -24,7 +24,7 @@ Public Sub GenerateDocumentExpiryAlerts(ByVal pNode As Integer, ByVal pOpr As In
             ' runs.
             objDataTableAcTypeAlertParameters = OpenDataTable("Select * from AcTypeAlertParameters where AlertCode=" & clsEnums.AlertCode.LimitDocumentCheck, "AcTypeAlertParameters", True)
             If objDataTableAcTypeAlertParameters.Rows.Count = 0 Then Exit Sub
-            If DBType = DataBaseTypeEnum.Access Then
+            If DBType = DataBaseTypeEnum.MSACCESS Then
                 ' The name carries the time, node and operator so that concurrent runs do not
                 ' share a table.
                 tmpTableName = "#tmpAP" & Now.ToString("ddMMyyHHmmssff") & pNode & pOpr
@@ -153,7 +153,7 @@ NextRecord:
         Finally
             ' Finally also runs after the early Exit Sub calls. On Access the connection is
             ' closed; otherwise the temporary table is dropped.
-            If DBType = DataBaseTypeEnum.Access Then
+            If DBType = DataBaseTypeEnum.MSACCESS Then
                 cnClose()
             Else
                 DropTableExist(tmpTableName, True)
@@ -196,7 +196,7 @@ NextRecord:
             ' runs.
             objDataTableAcTypeAlertParameters = OpenDataTable("Select * from AcTypeAlertParameters where AlertCode=" & clsEnums.AlertCode.SecurityStockDocExpiry, "AcTypeAlertParameters", True)
             If objDataTableAcTypeAlertParameters.Rows.Count = 0 Then Exit Sub
-            If DBType = DataBaseTypeEnum.Access Then
+            If DBType = DataBaseTypeEnum.MSACCESS Then
                 tmpTableName = "#tmpAP" & Now.ToString("ddMMyyHHmmssff") & pNode & pOpr
             Else
                 tmpTableName = "tmpAP" & Now.ToString("ddMMyyHHmmssff") & pNode & pOpr
@@ -296,7 +296,7 @@ NextRecord:
             End If
         Catch obex As Exception
         Finally
-            If DBType = DataBaseTypeEnum.Access Then
+            If DBType = DataBaseTypeEnum.MSACCESS Then
                 cnClose()
             Else
                 DropTableExist(tmpTableName, True)

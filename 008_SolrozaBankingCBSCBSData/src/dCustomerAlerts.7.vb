@@ -23,7 +23,7 @@ Partial Public Class dCustomerAlerts
       ' nothing to do.
       dtFDAlerts = OpenDataTable("Select * from AcTypeAlertParameters where AlertCode=" & CType(Enums.ALERTCODE.BANK_GUARANTEE_MATURITY_ALERTS, Integer), "AcTypeAlertParameters", True)
       If dtFDAlerts.Rows.Count = 0 Then Exit Sub
-      If DBType = Enums.EnumClass.DataBaseTypeEnum.MSSql Then
+      If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
         ' The # prefix makes this a session-local SQL Server temp table, which goes away when
         ' the connection closes in Finally. The name is 14 timestamp digits plus node and
         ' operator, so parallel runs do not share a table.
@@ -83,7 +83,7 @@ Partial Public Class dCustomerAlerts
         If Val(dtCBAlerts.Rows(lngIndex3)("isLive1").ToString) = 0 Then Continue For
         ' This bank nature forces e-mail on regardless of customer and account settings. It must
         ' run before the address check below, so a blank address still turns e-mail off.
-        If mBankNature = Enums.BankNature.ProMutual Then
+        If mBankNature = Enums.EnumClass.BankNature.ProMutual Then
           dtCBAlerts.Rows(lngIndex3)("EmailAllowed") = 1
           dtCBAlerts.Rows(lngIndex3)("EmailAlert1") = 1
         End If
@@ -171,7 +171,7 @@ Partial Public Class dCustomerAlerts
       End If
     Catch ex As Exception
     Finally
-      If DBType = Enums.EnumClass.DataBaseTypeEnum.MSSql Then
+      If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
         ' Closing the connection also removes the # temp table.
         cnClose()
       Else
@@ -211,7 +211,7 @@ Partial Public Class dCustomerAlerts
       ' watermark saved at the end.
       dtFDAlerts = OpenDataTable("Select * from AcTypeAlertParameters where AlertCode=" & CType(Enums.ALERTCODE.STOCK_STATEMENT_DUE_ALERTS, Integer), "AcTypeAlertParameters", True)
       If dtFDAlerts.Rows.Count = 0 Then Exit Sub
-      If DBType = Enums.EnumClass.DataBaseTypeEnum.MSSql Then
+      If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
         ' The session temp table disappears with the connection closed in Finally; the
         ' timestamp, node and operator keep names apart.
         sTempTableName = "#tmpAP" & System.DateTime.Now.ToString("ddMMyyHHmmssff") & pNode & pOpr
@@ -264,7 +264,7 @@ Partial Public Class dCustomerAlerts
         If Val(dtCBAlerts.Rows(lngIndex3)("isLive1").ToString) = 0 Then Continue For
         ' This forced e-mail must precede the address check, so a blank or "@" address still
         ' disables it.
-        If mBankNature = Enums.BankNature.ProMutual Then
+        If mBankNature = Enums.EnumClass.BankNature.ProMutual Then
           dtCBAlerts.Rows(lngIndex3)("EmailAllowed") = 1
           dtCBAlerts.Rows(lngIndex3)("EmailAlert1") = 1
         End If
@@ -340,7 +340,7 @@ Partial Public Class dCustomerAlerts
       End If
     Catch ex As Exception
     Finally
-      If DBType = Enums.EnumClass.DataBaseTypeEnum.MSSql Then
+      If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
         ' Closing the connection also removes the # temp table.
         cnClose()
       Else

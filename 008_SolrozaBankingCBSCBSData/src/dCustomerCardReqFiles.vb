@@ -1,4 +1,4 @@
-Imports Solroza.Banking.CBS.iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 
 ''' <summary>
 ''' Numbers and stores card request files. Each new row gets an Auto number, a file sequence and a
@@ -41,7 +41,7 @@ Public Class dCustomerCardReqFiles : Inherits DataCommon
                     ' A working date is used only for a finance corporation, and a missing one is
                     ' filled from the bank working date. For other banks mDate keeps its default
                     ' value.
-                    If getBankNature() = iCBSEnums.enumBankNature.FinanceCorporation Then
+                    If getBankNature() = Solroza.Banking.CBS.Enums.EnumClass.BankNatureEnum.FinanceCorporation Then
                         If IsDateNull(Dr.Item("workingdate")) Then
                             Dr.Item("workingdate") = getBankWorkingDate()
                         End If

@@ -116,8 +116,8 @@ Public Class dCustomerCardRequest
                        " CU.Title, CU.Marital, CU.ResPhone1, CU.OffPhone1, CU.ResFax, CU.OffFax, " & _
                        " C.IDNumber,CU.PassportNumber,CU.LicenceNo,C.BirthPlace," & _
                        " CU.BirthDate,CU.Country,CU.ResCity, C.ClientLanguage,CU.Country as Nationality,C.EmploymentStatus, CU.BranchCode, CU.Title " & _
-                       IIf(Me.DBType = Enums.EnumClass.DataBaseTypeEnum.OracleDB, "||", "+") & "' ' " & _
-                        IIf(Me.DBType = Enums.EnumClass.DataBaseTypeEnum.OracleDB, "||", "+") & " CU.Name as Adr1, CU.ResAddress1 as Adr2, CU.ResAddress2 as Adr3, " & _
+                       IIf(Me.DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE, "||", "+") & "' ' " & _
+                        IIf(Me.DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE, "||", "+") & " CU.Name as Adr1, CU.ResAddress1 as Adr2, CU.ResAddress2 as Adr3, " & _
                        " States.Name as Adr4,CU.ResAddress3 as Adr5, CU.ResPin as PostCode," & _
                        " CU.ResCity as ClientCity, CU.EmailID,C.ServiceContactID,C.ConditionSet,C.ClientLimit,C.LimitCurrency," & _
                        " C.AcNo, C.SettlementMethod, C.ClientLevel, C.BillingLevel, C.ParentApllNumber," & _

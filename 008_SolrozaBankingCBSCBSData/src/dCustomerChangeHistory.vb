@@ -1,6 +1,6 @@
 Imports System.Data
 Imports System.Data.OracleClient
-Imports Solroza.Banking.CBS.CBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports System
 Imports Solroza.Banking.CBS.Cache
 

@@ -132,7 +132,7 @@ Public Class dCustomerDeathHistory
 
             ' Oracle has no TOP, so RowNum<2 limits the result to one row. Neither query has ORDER
             ' BY, so when several entries match, the database picks the row.
-            If DBType = EnumClass.DataBaseTypeEnum.dbOracle Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
 
                 sQuery = "select cd.Auto,c.code,c.name,c.rescity,cd.deathdate,cd.entrydate, " & _
                         " (select alphacode from users where code=cd.entryopr) As operator " & _

@@ -63,7 +63,7 @@ Public Class dCustomerDefaultPara
 
             ' Oracle needs NVL and SQL Server needs ISNULL. A custom FieldDescr overrides the
             ' default description from TableAndFieldNames.
-            If DBType = EnumClass.DataBaseTypeEnum.dbOracle Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 dtKYCParameters = OpenDataTable("select c.TableCode,C.FieldCode,t.TableName,t.FieldName,nvl(c.FieldDescr,t.FieldDescription) as FieldDescription " & _
                                             "from CustomerKYCPara c, " & _
                                             " TableAndFieldNames  t where c.TableCode=t.TableNumber and c.FieldCode=t.FieldNumber and " & _

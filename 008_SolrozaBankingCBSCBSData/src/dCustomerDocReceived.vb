@@ -1,5 +1,5 @@
 Imports System.Web
-Imports CBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports Solroza.Banking.CBS.Enums
 
 ''' <summary>
@@ -245,7 +245,7 @@ Public Class dCustomerDocReceived
             qUp = "Update CustomerDocReceived set authorised=1,status=0,Supervisor=" & pCorrSpr & ",AuthoNode=" & pCorrAuthNode & ","
             ' Oracle needs to_Date with an explicit mask. The other branch sends a dd/MMM/yyyy
             ' HH:mm:ss literal. en-US fixes the month names whatever the thread culture is.
-            If DBType = EnumClass.DataBaseTypeEnum.OracleDB Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 qUp = qUp & "AuthoTime=to_Date('" & GetDateStringForSQL(Now) & " " & TimeOfDay.ToString("HH:mm:ss", New System.Globalization.CultureInfo("en-US")) & "','dd-Mon-yyyy HH24:MI:ss')  where " & GetIsNullForSQL() & "(Authorised,0)=0  and CustId=" & pCustId
             Else
                 qUp = qUp & "AuthoTime='" & Now.ToString("dd/MMM/yyyy", New System.Globalization.CultureInfo("en-US")) & " " & TimeOfDay.ToString("HH:mm:ss", New System.Globalization.CultureInfo("en-US")) & "'  where " & GetIsNullForSQL() & "(Authorised,0)=0  and CustId=" & pCustId

@@ -1,6 +1,6 @@
 Imports System.Web
 Imports System.Text.RegularExpressions
-Imports CBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports Solroza.Banking.CBS.Enums
 
 ''' <summary>

@@ -63,7 +63,7 @@ Public Class dCustomerPISDetails
         Dim pSQLString As String
         Dim pNextValue As String
         Try
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.oracleclient Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
                 pSQLString = " Select NriOcbCode from CustomerPISDetails " & " where UPPER(NriOcbCode) like '" & Left(pCustomerName.Trim.ToUpper, 1).Replace("'", "''") & "%' and Rownum < 2 Order By NriOcbCode Desc "
             Else
                 pSQLString = " Select top 1 NriOcbCode from CustomerPISDetails " & " where UPPER(NriOcbCode) like '" & Left(pCustomerName.Trim.ToUpper, 1).Replace("'", "''") & "%' Order By NriOcbCode Desc "

@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 
 Imports System.Data
-Imports iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 
 
 Imports Functions

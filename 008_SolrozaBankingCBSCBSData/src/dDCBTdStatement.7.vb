@@ -118,7 +118,7 @@ Partial Public Class dDCBTdStatement
             Else
                 sCommonTbl1 = "Monthlytransactions"
             End If
-            If DBType = DataBaseTypeEnum.SQLOLEDB Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 sCommonTbl = "#" & sCommonTbl
             End If
 

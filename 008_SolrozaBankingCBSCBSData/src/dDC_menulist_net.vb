@@ -2,7 +2,7 @@ Option Strict On
 Option Explicit On
 
 
-Imports Solroza.Banking.CBS.iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 
 ''' <summary>
 ''' The same menu tree operations, run against DC_menulist_net, which has a single FunctionName

@@ -286,7 +286,7 @@ Public Class dDPClientMaster
             ' Only authorised (Authorised 1), live rows of this DPID are listed, with descriptions
             ' taken from the EN-US rows of each lookup table. The DPID is matched as given,
             ' without the trimming and upper-casing the other lookups apply.
-            If DBType = EnumClass.DataBaseTypeEnum.Sql Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 sQuery = "SELECT " + GetFieldNames(TableName, "a") + ",b.Descr AS ClientTypeDesc,c.Descr AS ClientSubTypeDesc,d.Descr AS CategoryDesc,e.Descr AS OccupationDesc "
                 ' An unknown BankAcType shows as an empty string here, and any Gender other than 1
                 ' shows as Male.

@@ -239,7 +239,7 @@ Public Class dDailyDepositTransaction
             ' On SQL Server an entry at status 2 or 9 is kept out of the join, so its account
             ' still appears with a null amount. The Oracle branch instead drops such accounts
             ' through the NOT IN subquery.
-            If DBType = DataBaseTypeEnum.SqlDataBase Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 sSQL = " select a.branchCode,a.Acno,b.name  , a.InstallmentAmount, 1 as DepNo , m.TRansactionAmount    from Accounts b ,  AccountType d, depositmaster a  left outer join  DailyDepositTransaction  m on a.acno = m.acno and IsNull(m.status,0) <> 2 and IsNull(m.status,0) <> 9  and m.ImportDate = '" & GetDateStringForSQL(CDate(pDate), False) & "'  where a.acno = b.acno   and IsNull(a.status,0) <> 9  and IsNull(b.status,0) <> 9  and a.scheme = d.code and b.currencycode=d.currencycode   and d.schemenature = 'D'  and a.Agent = " & plngAgentCode & " " & sCondition & " and b.authorised = 0  order by a.acno "
             Else
                 sSQL = " select a.branchCode,a.Acno,b.name  , a.InstallmentAmount, 1 as DepNo , m.TRansactionAmount    from Accounts b , AccountType d, depositmaster a  left outer join  DailyDepositTransaction  m on a.acno = m.acno and m.ImportDate = '" & GetDateStringForSQL(CDate(pDate), False) & "' " _
@@ -271,7 +271,7 @@ Public Class dDailyDepositTransaction
             If pBranchCode <> 0 Then
                 sCondition = sCondition & " and a.branchcode = " & pBranchCode
             End If
-            If DBType = DataBaseTypeEnum.SqlDataBase Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 sSQL = " select a.branchCode,a.Acno,b.name  , a.InstallmentAmount, 1 as DepNo , m.TRansactionAmount    from Accounts b , agentaccountmapping aam , AccountType d, depositmaster a  left outer join  DailyDepositTransaction  m on a.acno = m.acno and m.ImportDate = '" & GetDateStringForSQL(CDate(pDate), False) & "'  where aam.acno = a.acno and isnull(aam.status,0) =0 and a.acno = b.acno   and IsNull(a.status,0) <> 9  and IsNull(b.status,0) <> 9  and a.scheme = d.code and b.currencycode=d.currencycode   and d.schemenature = 'D'  and aam.Agentid = " & plngAgentCode & " " & sCondition
                 sSQL = sSQL & " and Isnull(b.Authorised,0) = 0  order by a.acno "
             Else
@@ -340,7 +340,7 @@ Public Class dDailyDepositTransaction
         Dim dr As DataRow
         Dim dTotal As Decimal
         Try
-            If DBType = DataBaseTypeEnum.OracleClient Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
                 strsql.Append("select " & RetFieldList & " from   DailyDepositTransaction a left outer join Users b on a.operator = b.code ,dailyagent c, accounts d  where a.BranchCode = " & pBranchCode & " and AgentCode = " & pAgentCode & " and a.acno = d.acno  and  a.agentcode = c.code  and a.branchcode = c.branchcode ")
             Else
                 strsql.Append("select " & RetFieldList & " from   DailyDepositTransaction a left outer join Users b on a.operator = b.code ,dailyagent c, accounts d  where a.BranchCode = " & pBranchCode & " and AgentCode = " & pAgentCode & " and a.acno = d.acno  and  a.agentcode = c.code  and a.branchcode = c.branchcode ")
@@ -460,9 +460,9 @@ Public Class dDailyDepositTransaction
         Dim sqlStr As String
         Dim dt As New DataTable
         Try
-            If DBType = DataBaseTypeEnum.SqlDataBase Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 sqlStr = " Select  isnull(sum(TransactionAmount),0)  from dailydepositTransaction a , DailyAgent b  where a.ImportDate = '" & GetDateStringForSQL(pForDate, False) & "' and a.agentCode = b.code   and b.collectionAccount = " & pdblCollectionAc & " and (a.status <> 2 and IsNull(a.status,0) <> 9 ) and a.branchcode = b.branchcode and a.agentcode= " & pAgentCode
-            ElseIf DBType = DataBaseTypeEnum.OracleClient Then
+            ElseIf DBType = DataBaseTypeEnum.ORACLE Then
                 sqlStr = " Select  nvl(sum(TransactionAmount),0)  from dailydepositTransaction a , DailyAgent b   where a.ImportDate = '" & GetDateStringForSQL(pForDate, False) & "'  and a.agentCode = b.code    and b.collectionAccount = " & pdblCollectionAc & " and (a.status <> 2 and nvl(a.status,0) <> 9 ) and a.branchcode = b.branchcode and a.agentcode= " & pAgentCode
             End If
 
@@ -881,7 +881,7 @@ Public Class dDailyDepositTransaction
             ' On SQL Server the # prefix makes a temporary table private to the connection;
             ' elsewhere an ordinary table is created. The name carries the branch code and the
             ' current time so runs for different branches get different names.
-            If DBType = DataBaseTypeEnum.SqlDataBase Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 tmpTable = "#tmpDdepComm" & pBranchCode & Now.ToString("hhMMss")
             Else
                 tmpTable = "tmpDdepComm" & pBranchCode & Now.ToString("hhMMss")
@@ -926,7 +926,7 @@ Public Class dDailyDepositTransaction
             ExecuteQuery(sSQL, False, 180)
             ' The added columns start null for every agent. An agent with nothing in a bucket
             ' keeps null there, and the final step reads that as 0.
-            If DBType = DataBaseTypeEnum.SqlDataBase Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 sSQL = "ALTER TABLE  " & tmpTable & " ADD LienColl MONEY, Liencommission MONEY," _
                                        & "Collection1 MONEY , Commission1 MONEY,Collection2 MONEY, Commission2 MONEY,TotalCommission MONEY "
             Else
@@ -1081,7 +1081,7 @@ Public Class dDailyDepositTransaction
         Finally
             ' Runs on success and on error, so a failed run still removes the table. The SQL
             ' Server temporary table and the ordinary table use different drop helpers.
-            If DBType = DataBaseTypeEnum.SqlDataBase Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 DropTempTableExist(tmpTable, True)
             Else
                 DropTableExist(tmpTable, True)
@@ -1103,7 +1103,7 @@ Public Class dDailyDepositTransaction
 
         Try
 
-            If DBType = DataBaseTypeEnum.SqlDataBase Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 tmpTable = "#tmpDdepComm" & pBranchCode & Now.ToString("hhMMss")
             Else
                 tmpTable = "tmpDdepComm" & pBranchCode & Now.ToString("hhMMss")
@@ -1144,7 +1144,7 @@ Public Class dDailyDepositTransaction
                                 & " Order by a.AgentCode"
             End If
             ExecuteQuery(sSQL, False, 180)
-            If DBType = DataBaseTypeEnum.SqlDataBase Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 sSQL = "ALTER TABLE  " & tmpTable & " ADD LienColl MONEY, Liencommission MONEY," _
                                        & "Collection1 MONEY , Commission1 MONEY,Collection2 MONEY, Commission2 MONEY,TotalCommission MONEY "
             Else
@@ -1285,7 +1285,7 @@ Public Class dDailyDepositTransaction
             Throw VSTLError(excdp, "GetListForAgentCommissionMonthWiseBRISARELForDetailRep", gModuleName, True)
         Finally
             ' Drops the table on success and on error, as in the summary version.
-            If DBType = DataBaseTypeEnum.SqlDataBase Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 DropTempTableExist(tmpTable, True)
             Else
                 DropTableExist(tmpTable, True)

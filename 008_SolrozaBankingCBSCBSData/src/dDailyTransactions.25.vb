@@ -26,7 +26,7 @@ Partial Public Class dDailytransactions
         str345CmdStmt = ""
         Dim dt345Stmt As New DataTable
         Try
-            If DBType = Enums.DataBaseTypeEnum.Sybase Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 ' The temp table name carries the terminal id so statements run from different
                 ' terminals do not collide. On Sybase the '#' prefix makes it a session temp
                 ' table.
@@ -50,7 +50,7 @@ Partial Public Class dDailytransactions
             End If
 
             If pOnlyNillTrnAc = True Then
-                If DBType = Enums.DataBaseTypeEnum.Oracle Then
+                If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                     ' Nil mode gives one synthetic "No Transactions" row per account with no
                     ' balances row between the two dates. Its opening balance is the first
                     ' balances row after pToDate, or the account's opening balance when none
@@ -83,7 +83,7 @@ Partial Public Class dDailytransactions
                     str345CmdStmt = str345CmdStmt & " order by acno"
                 End If
 
-                If DBType = Enums.DataBaseTypeEnum.Sybase Then
+                If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     ExecuteQuery(str345CmdStmt, False, 180)
                 Else
                     ExecuteQuery(str345CmdStmt, True, 180)
@@ -91,7 +91,7 @@ Partial Public Class dDailytransactions
 
                 ' Closing is set equal to opening so the synthetic row shows no movement.
                 str345CmdStmt = "update " & str345CmdStmtTmp & " set clbal=opbal"
-                If DBType = Enums.DataBaseTypeEnum.Sybase Then
+                If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     ExecuteQuery(str345CmdStmt, False, 180)
                 Else
                     ExecuteQuery(str345CmdStmt, True, 180)
@@ -99,7 +99,7 @@ Partial Public Class dDailytransactions
 
                 str345CmdStmt = "select * from " & str345CmdStmtTmp & " order by acno,tdate,recno"
             Else
-                If DBType = Enums.DataBaseTypeEnum.Oracle Then
+                If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                     ' Daily rows are not filtered by date. Every authorised, status-0 row in
                     ' dailytransactions for the range is taken. Credit is crdr below 4 and
                     ' debit is crdr above 3, so the two columns never both hold the amount.
@@ -113,7 +113,7 @@ Partial Public Class dDailytransactions
                                     " a.currencycode,at.alphacode,at.code as atype,d.ValueDate,br.alphacode as bralpha ,g.SubGroupAuto,bs.Descr as BalSubName,bs.GroupId " &
                                     " from dailytransactions d,accounts a,accounttype at,branchmaster br ,GLPL G ,BalanceSheetSubGroupMst bs  " &
                                     " where d.branchcode=br.code and a.actype=at.code and a.currencycode=at.currencycode and d.acno=a.acno and d.authorised=1 and nvl(d.status,0)=0" &
-                                    " and (d.type<27 or d.type is null)  and d.acno between " & pFromAc & " and " & pToAc & " and d.vouchertype<>" & Enums.TransactionCodesEnum.CollectionTypeTrn & " and G.SubGroupAuto = bs.Auto and G.Acno = a.acno " & str345CmdBalSubGroup & ""
+                                    " and (d.type<27 or d.type is null)  and d.acno between " & pFromAc & " and " & pToAc & " and d.vouchertype<>" & Enums.EnumClass.TransactionCodesEnum.CollectionTypeTrn & " and G.SubGroupAuto = bs.Auto and G.Acno = a.acno " & str345CmdBalSubGroup & ""
                 Else
                     str345CmdDaily = "select d.acno as acno,d.trndate as tdate,trntype=isnull((select name from transactiontype where code=d.type),'')," &
                                         "d.particulars,  d.chequenumber,d.depositnumber,d.crdr,d.amount,d.auto as recno,d.branchcode,a.name,a.customernumber as custno, " &
@@ -123,7 +123,7 @@ Partial Public Class dDailytransactions
                                         " a.currencycode,at.alphacode,at.code as atype,d.ValueDate,br.alphacode as bralpha ,g.SubGroupAuto,bs.Descr as BalSubName,bs.GroupId into " & str345CmdStmtTmp &
                                         " from dailytransactions d,accounts a,accounttype at,branchmaster br ,GLPL G ,BalanceSheetSubGroupMst bs  " &
                                         " where d.branchcode=br.code and a.actype=at.code and a.currencycode=at.currencycode and d.acno=a.acno and d.authorised=1 and IsNull(d.status,0)=0" &
-                                        " and (d.type<27 or d.type is null)  and d.acno between " & pFromAc & " and " & pToAc & " and d.vouchertype<>" & Enums.TransactionCodesEnum.CollectionTypeTrn & " and G.SubGroupAuto = bs.Auto and G.Acno = a.acno " & str345CmdBalSubGroup & ""
+                                        " and (d.type<27 or d.type is null)  and d.acno between " & pFromAc & " and " & pToAc & " and d.vouchertype<>" & Enums.EnumClass.TransactionCodesEnum.CollectionTypeTrn & " and G.SubGroupAuto = bs.Auto and G.Acno = a.acno " & str345CmdBalSubGroup & ""
                 End If
 
 
@@ -145,7 +145,7 @@ Partial Public Class dDailytransactions
                                     GetIsNullForSQL() & "(a.openingbalance,0) balance,a.basetype as basetype, " &
                                     " a.currencycode,at.alphacode,at.code as atype,m.ValueDate,br.alphacode as bralpha ,g.SubGroupAuto,bs.Descr as BalSubName,bs.GroupId "
 
-                    If DBType = Enums.DataBaseTypeEnum.Oracle Then
+                    If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                         ' The monthly query creates the table only when neither date is the
                         ' working date. Otherwise the daily query creates it and the monthly
                         ' rows are appended through UNION ALL, so the INTO or CREATE clause
@@ -161,7 +161,7 @@ Partial Public Class dDailytransactions
 
                     str345CmdMonthly = str345CmdMonthly & " from monthlytransactions m,accounts a,accounttype at,branchmaster br ,GLPL G ,BalanceSheetSubGroupMst bs  " &
                                     " where m.branchcode=br.code  and  a.actype=at.code and a.currencycode=at.currencycode and m.acno=a.acno and m.authorised=1 and " & GetIsNullForSQL() & "(m.status,0)=0" &
-                                    " and (m.type<27 or m.type is null)  and m.acno between " & pFromAc & " and " & pToAc & " and m.vouchertype<>" & Enums.TransactionCodesEnum.CollectionTypeTrn &
+                                    " and (m.type<27 or m.type is null)  and m.acno between " & pFromAc & " and " & pToAc & " and m.vouchertype<>" & Enums.EnumClass.TransactionCodesEnum.CollectionTypeTrn &
                                     " and m.trndate between '" & GetDateStringForSQL(pFromDate, False) & "' and '" & GetDateStringForSQL(pToDate, False) & "' " &
                                     " and G.SubGroupAuto = bs.Auto and G.Acno = a.acno " & str345CmdBalSubGroup & " "
 
@@ -197,7 +197,7 @@ Partial Public Class dDailytransactions
                 ' The ORDER BY here fixes the insert order of the temp table. The final select
                 ' below orders by acno only.
                 str345CmdStmt = str345CmdStmt & " order by acno,tdate,recno "
-                If DBType = Enums.DataBaseTypeEnum.Sybase Then
+                If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     ExecuteQuery(str345CmdStmt, False, 180)
                 Else
                     ExecuteQuery(str345CmdStmt, True, 180)

@@ -87,7 +87,7 @@ Partial Public Class dDailytransactions
         Try
             ' SQL Server can update through a joined FROM clause. Oracle gets the same row set
             ' through a correlated IN subquery.
-            If DBType = EnumClass.DataBaseTypeEnum.SQL Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 SqlQuery = "update trnothpayment set status = 1  " & _
                 " from trnothpayment t, dailytransactions d " & _
                 "  Where d.BranchCode = t.BranchCode And d.TrnDate = t.TrnDate And d.auto = t.dailytrnno " & _
@@ -234,7 +234,7 @@ Partial Public Class dDailytransactions
             If Val(ConfigurationManager.AppSettings("stopalert") & "") = 1 Then
                 PrintAdvice = " ,PrintAdvice=2 "
             End If
-            If DBType = EnumClass.DataBaseTypeEnum.SQL Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 'employee transfer revert - adding another condition as (type = 45 and vouchertype = 156)
                 SqlQuery = "update dailytransactions set authorised = 1, supervisor = " & iSupervisor & _
                     ", authorisationnode = " & iAuthoNode & ", authorisationtime = getdate() " & PrintAdvice & "  " & _

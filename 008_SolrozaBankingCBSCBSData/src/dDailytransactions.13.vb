@@ -228,7 +228,7 @@ Partial Public Class dDailytransactions
             ' Option 1 gives one row per account with the summed pending amount. Option 2 gives
             ' the individual pending rows for the accounts in pAcnoList, ordered by Auto.
             If pOptionId = 1 Then
-                If DBType = DataBaseTypeEnum.SQLServer2005 Then
+                If DBType = DataBaseTypeEnum.SQLSERVER Then
                     selQuery = "Select Acno,IsNull(Sum(Amount),0) From DailyTransactions Where ScrollId=" & pScrollId & " And BranchCode=" & pBranchId & " And TrnDate='" & pTrnDate.ToString(SQLDATEFORMAT, usCulture) & "' And IsNull(Status,0)=0 And Authorised=0 Group By Acno Order By Acno"
                 ElseIf DBType = DataBaseTypeEnum.Oracle Then
                     selQuery = "Select Acno,Nvl(Sum(Amount),0) From DailyTransactions " & _

@@ -124,7 +124,7 @@ Partial Public Class dDailytransactions
                 ' TotalCommutedAmount of 50000 with CommutedAmount 20000 becomes 70000, and a
                 ' credit with pAmount 20000 takes it back to 50000.
                 If pVoucherType = VoucherTypesEnum.PPCommuted Then
-                    If DBType = EnumClass.DataBaseTypeEnum.MSSQL Then
+                    If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                         ' PPONo is compared upper-cased on both sides after trimming the argument,
                         ' so case and outer spaces in pPPONo do not matter. Embedded quotes are
                         ' doubled.
@@ -135,7 +135,7 @@ Partial Public Class dDailytransactions
                                       & "where Upper(PPONo)='" & pPPONo.Trim.ToUpper.Replace("'", "''") & "' "
                     End If
                 ElseIf pVoucherType = VoucherTypesEnum.PPCOMMUTEDCREDIT Then
-                    If DBType = EnumClass.DataBaseTypeEnum.MSSQL Then
+                    If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                         sSql = "update Pensionmaster set TotalCommutedAmount=isnull(TotalCommutedAmount,0)-" & pAmount _
                                    & " where Upper(PPONo)='" & pPPONo.Trim.ToUpper.Replace("'", "''") & "' "
                     ElseIf DBType = EnumClass.DataBaseTypeEnum.Oracle Then
@@ -146,7 +146,7 @@ Partial Public Class dDailytransactions
             Else
                 ' Any outcome other than Pass sets status 9 on every TrnPensionPayment row for
                 ' this PPONo, whatever the voucher type.
-                If DBType = EnumClass.DataBaseTypeEnum.MSSQL Then
+                If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     sSql = "update TrnPensionPayment set Status=9 " _
                                     & "where Upper(PPONo)='" & pPPONo.Trim.ToUpper.Replace("'", "''") & "' "
                 ElseIf DBType = EnumClass.DataBaseTypeEnum.Oracle Then
@@ -171,7 +171,7 @@ Partial Public Class dDailytransactions
                                     ByVal pLockerStatus As Short, ByVal pTransAmount As Decimal, ByVal pNextRentDueDate As Date) As Boolean
         Dim sSql As String = ""
         Try
-            If DBType = EnumClass.DataBaseTypeEnum.MSSQL Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 ' Locker rows with status pLockerStatus or 6 have the amount added to rentpaid,
                 ' with a null counted as 0, and both dates replaced.
                 sSql = "update locker set rentpaid=isnull(rentpaid,0)+" & pTransAmount & ",rentpaiddate='" & GetDateStringForSQL(pTransDate, False) _

@@ -117,7 +117,7 @@ Partial Public Class dDailytransactions
                 Else
                     'Get the opening balance from the balances table
                     Dim decNewOpBal As Decimal = 0
-                    If Me.DBType = DataBaseTypeEnum.OracleDB Then
+                    If Me.DBType = DataBaseTypeEnum.ORACLE Then
                         strSQL = "Select * from (SELECT OpeningBalance FROM Balances WHERE AcNo=" & CStr(pAcNo) & " AND" + _
                             " TrnDate > '" & pTrnDate.ToString(SQLDATEFORMAT(False), usCulture) & "' AND BranchCode=" & CStr(pBranchCode) & " ORDER BY TrnDate) where rownum<2"
                     Else
@@ -190,7 +190,7 @@ Partial Public Class dDailytransactions
                 strSQL = "select banknature from bankparameters"
                 dsData = OpenDataTable(strSQL, pConnObj, pTransObj)
                 If Not dsData.Rows.Count = 0 AndAlso Not dsData.Rows(0).IsNull("banknature") AndAlso dsData.Rows(0).Item("banknature") = BankNatureEnum.Islamic Then
-                    If Me.DBType = DataBaseTypeEnum.OracleDB Then
+                    If Me.DBType = DataBaseTypeEnum.ORACLE Then
                         strSQL = "select TrnDate," + GetIsNullForSQL() + "(ClosingBalance,0) + " + CStr(decAmount) + " ClosingBalance from Balances where AcNo=" + CStr(pAcNo) + " AND" + _
                             " TrnDate > '" & pTrnDate.ToString(SQLDATEFORMAT(False), usCulture) & "' and (" + GetIsNullForSQL() + "(ClosingBalance,0) + " + CStr(decAmount) + ")<0 and rownum<2 order by trndate"
                     Else

@@ -29,7 +29,7 @@ Partial Public Class dDailytransactions
         bolResult = False
         iQResult = 0
         Try
-            If DBType = DataBaseTypeEnum.DataBaseTypeOracleClient Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
 
                 ' In this branch cnSP must be an Oracle connection, because the command it creates
                 ' is held as an OracleCommand. Parameter names here use the p_ prefix instead of

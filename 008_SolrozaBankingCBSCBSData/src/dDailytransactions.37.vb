@@ -375,7 +375,7 @@ Partial Public Class dDailytransactions
         Try
             ' In the Oracle approval path the time comes from the database's sysdate and holds the
             ' date only. Every other path writes the client's Now with both date and time.
-            If Me.DBType = Solroza.Banking.CBS.Enums.EnumClass.DataBaseTypeEnum.OraOleDB Then
+            If Me.DBType = Solroza.Banking.CBS.Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
                 ' Only bytType 1 approves. Any other value is written as a rejection with
                 ' IsApproved 9.
                 If bytType = 1 Then

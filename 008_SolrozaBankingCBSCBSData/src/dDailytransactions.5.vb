@@ -27,7 +27,7 @@ Partial Public Class dDailytransactions
             vSelSql = "Delete from " & vMonthTable & " where TrnDate = '" & GetDateStringForSQL(pWorkingDate, False) & "'"
             ' Only Oracle and SQL Server build an insert statement. For any other DBType, vInsSQL
             ' stays Nothing.
-            If DBType = DataBaseTypeEnum.OracleDb Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
                 vInsSQL = "Insert into " & vMonthTable & "  " & dbHelper.GetSelectQuery(TableName)
             ElseIf DBType = DataBaseTypeEnum.SQLServer Then
                 vInsSQL = "Insert into " & vMonthTable & " as " & dbHelper.GetSelectQuery(TableName)

@@ -1,5 +1,5 @@
 Imports Solroza.Banking.CBS.Deposits
-Imports iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 Partial Public Class dDailytransactions
     Inherits DataCommon
     '///Used For Error Handling

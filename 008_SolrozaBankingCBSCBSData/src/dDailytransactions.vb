@@ -207,7 +207,7 @@ Partial Public Class dDailytransactions
         Dim strQuery As String
 
         Try
-            If DBType = CBSEnums.EnumClass.DataBaseTypeEnum.OracleClient Then
+            If DBType = CBSEnums.EnumClass.DataBaseTypeEnum.ORACLE Then
 
 
                 ' Oracle has no TOP, so the ordered query is wrapped and rownum<2 keeps the first
@@ -424,7 +424,7 @@ Partial Public Class dDailytransactions
             Dim recCount As Int16 = 0
             ' Oracle parameters are named without the "@" that SQL Server uses, and the names must
             ' match the stored procedure's parameters.
-            If DBType = EnumClass.DataBaseTypeEnum.OracleClient Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
 
                 cmd.Parameters.Add(GetDBParameter(cmd, "BranchCode", Data.DbType.Int32, iBranchId, Data.ParameterDirection.Input))
                 cmd.Parameters.Add(GetDBParameter(cmd, "TrnDate", Data.DbType.DateTime, dTrnDate, Data.ParameterDirection.Input))

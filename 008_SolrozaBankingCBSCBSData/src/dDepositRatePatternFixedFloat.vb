@@ -2,7 +2,7 @@ Option Strict On
 Option Explicit On
 
 Imports System.Data
-Imports iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports Solroza.Banking.CBS.Common
 
 ''' <summary>

@@ -1,5 +1,5 @@
 Imports System.Data
-Imports iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 
 
 ''' <summary>

@@ -1,5 +1,5 @@
 Imports System.Data
-Imports iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 
 ''' <summary>
 ''' Disbursement schedule per loan account, numbered by DisbNo from 1. Status 9 rows are left out by

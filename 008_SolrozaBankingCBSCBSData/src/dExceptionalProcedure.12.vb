@@ -23,7 +23,7 @@ Partial Public Class dExceptionalProcedure
 
             ' Oracle hands back rows through io_CV1, an IN OUT SYS_REFCURSOR, so the caller must
             ' bind that parameter and read the cursor; SQL Server returns the result set directly.
-            If DBType = EnumClass.DataBaseTypeEnum.OracleDB Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 strCreateBuilder.Append(" CREATE OR REPLACE    PROCEDURE LANVOVEX_REPEXCPNewAcOpnSubRem  ")
                 strCreateBuilder.Append("     (  ")
                 strCreateBuilder.Append("         p_ExceptionReport IN NUMBER,  ")
@@ -152,7 +152,7 @@ Partial Public Class dExceptionalProcedure
         Try
             Dim strQuery As String
 
-            If DBType = EnumClass.DataBaseTypeEnum.OracleDB Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 strCreateBuilder.Append("  CREATE OR REPLACE PROCEDURE LANVOVEX_REPEXCPNewAcOpnSublndtl ")
                 strCreateBuilder.Append("(  ")
                 strCreateBuilder.Append("    p_ExceptionReport  IN  NUMBER,  ")
@@ -302,7 +302,7 @@ Partial Public Class dExceptionalProcedure
         Try
             Dim strQuery As String
 
-            If DBType = EnumClass.DataBaseTypeEnum.OracleDB Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 strCreateBuilder.Append("  CREATE OR REPLACE  PROCEDURE LANVOVEX_REPEXCPNewAcOpSublnrepay")
                 strCreateBuilder.Append(" (  ")
                 strCreateBuilder.Append("     p_ExceptionReport IN NUMBER,  ")
@@ -434,7 +434,7 @@ Partial Public Class dExceptionalProcedure
         Try
             Dim strQuery As String
 
-            If DBType = EnumClass.DataBaseTypeEnum.OracleDB Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 strCreateBuilder.Append("CREATE OR REPLACE PROCEDURE LANVOVEX_REPEXCPNewAcOpSubLimAcc ")
                 strCreateBuilder.Append(" (")
                 strCreateBuilder.Append(" p_ExceptionReport IN NUMBER,")

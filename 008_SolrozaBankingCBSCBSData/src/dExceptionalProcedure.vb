@@ -19,7 +19,7 @@ Partial Public Class dExceptionalProcedure
 #Region "Public Methods"
     Public Function CreateLooseChequeStoredProc() As Boolean
         Try
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle10G Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
                 Dim objSB As New System.Text.StringBuilder
                 objSB.AppendLine("Create Or Replace PROCEDURE VSTL_REPEXCPWITHBYLOOSECHEQUE")
                 objSB.AppendLine("(")
@@ -119,7 +119,7 @@ Partial Public Class dExceptionalProcedure
     Public Function CreateTrnPassUnderDiscretionStoredProc() As Boolean
         Try
             Dim strSql As String
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle10G Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
                 strSql = "CREATE OR REPLACE PROCEDURE VSTL_REPEXCPTrnPassUnderDisc ( " & _
                          "P_BranchCode    IN  Number , " & _
                          "    P_WorkingDate   IN  Date , " & _
@@ -165,7 +165,7 @@ Partial Public Class dExceptionalProcedure
                            "         RAISE_APPLICATION_ERROR (-20000, v_err_msg); " & _
                            "   END; " & _
                            " END; "
-            ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.MsSQLServer Then
+            ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 If CheckStoredProcedureExists("VSTL_REPEXCPTrnPassUnderDiscretion") Then _
                      DropStoredProcedure("VSTL_REPEXCPTrnPassUnderDiscretion")
                 strSql = " Create PROCEDURE VSTL_REPEXCPTrnPassUnderDiscretion " & vbCrLf & _
@@ -235,7 +235,7 @@ Partial Public Class dExceptionalProcedure
 
     Public Function CreateChgLeakageInfoStoredProc() As Boolean
         Try
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle10G Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
                 Dim objSB As New System.Text.StringBuilder
                 objSB.AppendLine("Create Or Replace PROCEDURE VSTL_REPEXCPChargesLeakageInfo")
                 objSB.AppendLine("(")

@@ -369,7 +369,7 @@ Public Class dFDInterestRate
             Cult = System.Threading.Thread.CurrentThread.CurrentUICulture
             sLang = Cult.TextInfo.CultureName
             ' Any other database type leaves sSql empty.
-            If DBType = EnumClass.DataBaseTypeEnum.SQL Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 ' Description comes from the FDRatePattern row in the UI culture's language and
                 ' falls back to the EN-US row. Style 105 renders dates as dd-mm-yyyy.
                 sSql = "Select F.PatternNumber,R.Descr,Convert(Char(11),EffectiveDate,105) aS EffectiveDate,Convert(Char(11),ExpiryDate,105)as ExpiryDate,Convert(Decimal(15,2),UpToLimit) as DepositAmount ,Operator,Auto,R.Applicable From Fdinterestrate F,(SELECT a.Code as Code,isnull(b.Descr,a.Descr) AS Descr,a.Applicable FROM FDRatePattern a LEFT OUTER JOIN FDRatePattern b ON a.Code=b.Code AND UPPER(b.LangID)='" & sLang & "' WHERE UPPER(a.LangID)='EN-US') R  WHERE F.PatternNumber=R.Code Order By F.PatternNumber,cast(F.EffectiveDate as datetime)"

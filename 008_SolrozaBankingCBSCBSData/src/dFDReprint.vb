@@ -45,7 +45,7 @@ Public Class dFDReprint
         Try
             Dim iAuto As Integer
             For Each dr As DataRow In dt.Rows
-                If dr.RowState = DataRowState.Added AndAlso DBType = DataBaseTypeEnum.PostgreSQL Then
+                If dr.RowState = DataRowState.Added AndAlso DBType = DataBaseTypeEnum.ORACLE Then
                     iAuto = GetNextAutoNo(TableName)
                     dr.Item("auto") = iAuto
                     iAuto += 1
@@ -196,7 +196,7 @@ Public Class dFDReprint
             ' The account type code is taken from characters 5 to 7 of the account number's text.
             ' For example, 1001023000045 gives "023", which is 23. PostgreSQL uses substr here;
             ' other databases use substring.
-            If DBType = DataBaseTypeEnum.PostgreSQL Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
                 Sql = " Select  " & GetIsNullForSQL() & "(ReceiptPrinting,0) as ReceiptPrinting,AlPhacode From Accounttype " _
                           & " where cast(substr(cast(" & pAcno & " as varchar(20)),5,3) as integer)= code  "
             Else

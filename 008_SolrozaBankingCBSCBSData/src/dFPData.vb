@@ -1,4 +1,4 @@
-Imports Solroza.Banking.CBS.iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 ''' <summary>
 ''' Data access for FPData. Each row has an Auto key and a BatchId that groups rows. An Authorised
 ''' value of NULL or 0 means the row still awaits a supervisor.

@@ -1,4 +1,4 @@
-Imports Solroza.Banking.CBS.iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 ''' <summary>
 ''' FPDataMapping ties a fingerprint entry either to a customer (CustNo) or to an account signatory
 ''' (AcNo plus SignatoriesNo). Status NULL or 0 is an active mapping. Status 9 is what

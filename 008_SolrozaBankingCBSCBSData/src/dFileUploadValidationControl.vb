@@ -30,7 +30,7 @@ Public Class dFileUploadValidationControl
         Dim Extension As String = "", DuplicateChecking As Boolean = False
         Dim SizeChecking As Boolean = False, ExtensionChecking As Boolean = False, VirusChecking As Boolean = False, FileAccessChecking As Boolean = False
         Try
-            If DBType = EnumClass.DataBaseTypeEnum.OracleClient Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 strSQL = "SELECT fc.*,e.Extension,e.Size1 FROM FileCheckingParameter fc  left outer join ValidExtension e on e.ProcessType = fc.ProcessType " & _
                             " where fc.ProcessType = " & pProcessType & ""
             Else
@@ -45,7 +45,7 @@ Public Class dFileUploadValidationControl
                 DuplicateChecking = dt.Rows(0)("DuplicateChecking")
                 SizeChecking = dt.Rows(0)("SizeChecking")
                 Extension = IIf(IsDBNull(dt.Rows(0)("Extension")), "", dt.Rows(0)("Extension")).ToString
-                If DBType = EnumClass.DataBaseTypeEnum.OracleClient Then
+                If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                     ValidSize = IIf(Not IsNumeric(dt.Rows(0)("Size1")), 0, dt.Rows(0)("Size1"))
                 Else
                     ValidSize = IIf(Not IsNumeric(dt.Rows(0)("Size")), 0, dt.Rows(0)("Size"))
@@ -158,7 +158,7 @@ Public Class dFileUploadValidationControl
         Try
 
 
-            If DBType = EnumClass.DataBaseTypeEnum.SqlClient Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 strSQL = "Insert into FileControlHistory  (UploadDate,FileName,FileHash,ProcessType,IsFileAccessChecking,IsVirusInfected,IsDeleted, " & _
                         " IsExtensionCheckingFailed,IsDuplicate,IsSizeCheckingFailed,IsProcessed,ArchivalPath, " & _
                         " PassingLevel,UserId,IpAddress,Status,appservername,RefNo)  values (  '" & Date.Now.ToString("MM/dd/yyyy HH:mm:ss") & "', " & _
@@ -281,7 +281,7 @@ Public Class dFileUploadValidationControl
         Try
 
 
-            If DBType = EnumClass.DataBaseTypeEnum.OracleClient Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 strSQL = "Select Extension,Size1 from ValidExtension where ProcessType = " & pProcessType & ""
             Else
                 strSQL = "Select Extension,Size from ValidExtension where ProcessType = " & pProcessType & ""
@@ -290,7 +290,7 @@ Public Class dFileUploadValidationControl
             dt = OpenDataTable(strSQL, "", True)
             If Not dt Is Nothing AndAlso dt.Rows.Count > 0 Then
                 pExtension = IIf(IsDBNull(dt.Rows(0)("Extension")), "", dt.Rows(0)("Extension"))
-                If DBType = EnumClass.DataBaseTypeEnum.OracleClient Then
+                If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                     pSize = IIf(Not IsNumeric(dt.Rows(0)("Size1")), 0, dt.Rows(0)("Size1"))
                 Else
                     pSize = IIf(Not IsNumeric(dt.Rows(0)("Size")), 0, dt.Rows(0)("Size"))

@@ -17,7 +17,7 @@ Public Class dForexIFace
             ' Only the country description subquery differs between the two branches: Oracle takes
             ' the first match with rownum = 1, SQL Server with top 1. Any other column change must
             ' be made in both strings.
-            If Me.DBType = EnumClass.DataBaseTypeEnum.DBOra Then
+            If Me.DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 ' Only authorised=0 accounts of basetype 2, 3 or 4 are returned. The joins are
                 ' inner, so an account missing its accountmaster, accountcodes,
                 ' accounttypebranchparameters or currency row gives an empty table, not a partial

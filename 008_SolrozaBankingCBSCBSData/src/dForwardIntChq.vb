@@ -206,7 +206,7 @@ Public Class dForwardIntChq
                 ' SQL Server updates through a join with Accounts. The Oracle form filters on acno
                 ' with a subquery instead and sets both columns from a select on Dual. Both must
                 ' select the same rows.
-                If Me.DBType = EnumClass.DataBaseTypeEnum.DBSQL Then
+                If Me.DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     Query = " update ForwardIntChq set PrintDate = '" & _
                            GetDateStringForSQL(pPrintDate, False) & "' , " & _
                            " PrintOperator = " & pOpr & " from ForwardIntChq a , Accounts b " & _
@@ -214,7 +214,7 @@ Public Class dForwardIntChq
                                pFromAcNo & " and " & pToAcNo & " and b.branchcode between " & _
                                pFromBr & " and " & pToBr & " and (ChequeNo is null or chequeno = 0) " & _
                                   " and (PrintDate is null or printdate='') and IsIssueAuthorised = 1"
-                ElseIf Me.DBType = EnumClass.DataBaseTypeEnum.DBOra Then
+                ElseIf Me.DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                     Query = " update ForwardIntChq a set (PrintDate , PrintOperator ) = (Select '" & _
                                 GetDateStringForSQL(pPrintDate, False) & "' ," & _
                                     pOpr & " from Dual) " & _
@@ -227,7 +227,7 @@ Public Class dForwardIntChq
                 End If
             Else
                 'Query with Deposit No and Cheque Date 
-                If Me.DBType = EnumClass.DataBaseTypeEnum.DBSQL Then
+                If Me.DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     ' Individual mode also stores the cheque number and narrows the rows to one
                     ' deposit and cheque date. The account type and the account and branch ranges
                     ' still apply. pChqDate must hold a value that CDate accepts.
@@ -239,7 +239,7 @@ Public Class dForwardIntChq
                                pFromAcNo & " and " & pToAcNo & " and b.branchcode between " & _
                                pFromBr & " and " & pToBr & " and (ChequeNo is null or chequeno = 0) " & _
                                   " and (PrintDate is null or printdate='')  and IsIssueAuthorised = 1 and DepositNo = " & pDepositNo & " and ChequeDate = '" & GetDateStringForSQL(CDate(pChqDate), False) & "' "
-                ElseIf Me.DBType = EnumClass.DataBaseTypeEnum.DBOra Then
+                ElseIf Me.DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                     ' Oracle form of the individual update. Keep its conditions the same as the
                     ' SQL Server branch above.
                     Query = " update ForwardIntChq a set (PrintDate , PrintOperator ,chequeno )  = (Select '" & _

@@ -20,7 +20,7 @@ Partial Public Class dFriTrans
             Dim sql As String
             ' Oracle is tested first, so the bank nature and BankShortName checks below only ever
             ' pick among SQL Server queries. The first matching branch wins.
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.OracleDB Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
                 ' The Oracle query has no amtrtn column, so callers must not expect it here.
                 ' Status 8 and 9 rows are left out of issues. A status 8 row still counts as
                 ' realised when it was issued on an earlier day. Example: 1000 realised today with
@@ -169,7 +169,7 @@ Partial Public Class dFriTrans
     Public Function ObcContra(ByVal WorkingDate As Date, ByVal Hyn As String) As DataTable
         Try
             Dim sql As String
-            If (DBType = Enums.EnumClass.DataBaseTypeEnum.OracleDB) Then
+            If (DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE) Then
                 ' Issues leave out status 8 and require isrealised = 0. amtrel counts every
                 ' non-status-8 row realised today, plus status 8 rows realised today that were
                 ' issued on an earlier day.

@@ -4,7 +4,7 @@ Option Explicit On
 Imports System.Data.OleDb
 Imports System.Math
 Imports VB = Microsoft.VisualBasic
-Imports Solroza.Banking.CBS.iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 
 Partial Public Class dGLStatisticRep
     Inherits DataCommon

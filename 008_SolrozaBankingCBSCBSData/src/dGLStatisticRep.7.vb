@@ -4,7 +4,7 @@ Imports VB = Microsoft.VisualBasic
 
 Imports System.Data.OleDb
 Imports Solroza.Banking.CBS.Functions.clsMain
-Imports Solroza.Banking.CBS.iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 
 Partial Public Class dGLStatisticRep
     Inherits CBSData.DataCommon

@@ -3,7 +3,7 @@ Option Explicit On
 
 Imports System.Data.OracleClient
 Imports Microsoft.VisualBasic.Compatibility
-Imports iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports iCBS6.Utils
 Imports System.Web
 Imports System.Transactions

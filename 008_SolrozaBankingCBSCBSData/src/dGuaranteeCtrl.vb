@@ -90,7 +90,7 @@ Public Class dGuaranteeCtrl
                     " from GuaranteeCtrl a left outer join users b " & _
                     " on a.operator = b.code,BrGradeAcTypeCharges d, ChargesSubPattern e " & _
                     " where " & GetIsNullForSQL() & "(a.status,0) <> 9  " & _
-                    " and  d.chargesno = " & EnumClass.ChargesEnum.CommisionCharged & _
+                    " and  d.chargesno = " & Enums.EnumCharges.ChargesEnum.chgBankGuaranteeCommission & _
                     " and a.Commpatternno = d.PatternNo and d.patternno = e.patternno and a.Commsubpatternno = e.subpatternno "
             ' Deleted rows are always excluded above. Conditions other than these three add no
             ' further status filter.

@@ -1,6 +1,6 @@
 Imports System.Data.OracleClient
 Imports System.Data.OleDb
-Imports iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 Public Class dGuaranteeExtendHistory : Inherits DataCommon
     Private Const TableName As String = "GuaranteeExtendHistory"
     Private Const gModuleName As String = "Solroza.Banking.CBS.CBSData.dGuaranteeExtendHistory"

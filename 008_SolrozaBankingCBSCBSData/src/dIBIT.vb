@@ -1,7 +1,7 @@
 Option Strict Off
 Option Explicit On
 
-Imports iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports Solroza.Banking.CBS.Enums
 Imports System.Text
 Imports System.Data.OracleClient
@@ -297,7 +297,7 @@ Public Class dIBIT
                                           " and ind= " & ind & " and BranchCode=" & pBranchCode)
                             ExecuteQuery(sqlStr.ToString, True, 180)
                     End Select
-                Case EnumClass.DataBaseTypeEnum.Sybase
+                Case EnumClass.DataBaseTypeEnum.SQLSERVER
                     Select Case passReject
                         Case 1
                             sqlStr.Append(" update ibit set IsEntrySplit=1,issuesupervisor=" & issueSpr & _

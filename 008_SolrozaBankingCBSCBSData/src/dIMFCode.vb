@@ -86,7 +86,7 @@ Public Class dIMFCode : Inherits DataCommon
     Public Function GetIMFAcWise(ByVal pIMFCode As String) As DataTable
         Try
             Dim sSQL As String
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.Logic_Oracle8i Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
                 ' On Oracle both sides are upper-cased, so the match ignores case.
                 sSQL = " select a.imfcode,i.Code, a.Acno,a.name from Accounts a ,IMFCodeMaster i  where nvl(a.Status,0) <> " & Enums.EnumClass.AccountStatus.Close & " and nvl(a.imfcode,0) <> 0 and UPPER(i.code)  = '" & Replace(pIMFCode.ToUpper, "'", "''") & "' and a.imfcode  = i.Id "
             Else

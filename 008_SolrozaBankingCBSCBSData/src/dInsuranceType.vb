@@ -58,7 +58,7 @@ Public Class dInsuranceType
 
             ' Oracle and SQL Server run the same queries. Any other database type returns Nothing
             ' rather than an empty table.
-            If DBType = DataBaseTypeEnum.OracleClient Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
                 ' welranixCodes returns only codes in code order. Every other option returns
                 ' trimmed Code and Name sorted by name.
                 If intListOpt = myListOptions.welranixCodes Then
@@ -68,7 +68,7 @@ Public Class dInsuranceType
                     strQuery = "select ltrim(rtrim(Code)) as Code, ltrim(rtrim(Name)) as Name from  InsuranceType where compCode= " & intCompanyCode & "  order by  name"
                     Return (OpenDataTable(strQuery, TableName, True))
                 End If
-            ElseIf DBType = DataBaseTypeEnum.SqlClient Then
+            ElseIf DBType = DataBaseTypeEnum.SQLSERVER Then
                 If intListOpt = myListOptions.welranixCodes Then
                     strQuery = "select Code from InsuranceType where compCode= " & intCompanyCode & "  order by code"
                     Return (OpenDataTable(strQuery, TableName, True))

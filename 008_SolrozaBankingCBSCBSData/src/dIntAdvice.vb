@@ -174,7 +174,7 @@ Partial Public Class dIntAdvice
             mSQLStr = ""
             ' Only Oracle is tested here; every other DBType gets the SQL Server text, and the
             ' other rate methods follow the same rule except fGetAgClPattern.
-            If DBType = EnumClass.DataBaseTypeEnum.OracleDataBase Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 ' Old rates come from the period of the same code that ends the day before the new
                 ' period starts. A period starting on the 1st matches an old row ending on the
                 ' last day of the previous month. With no such row the old rate is NULL; NVL and
@@ -225,7 +225,7 @@ Partial Public Class dIntAdvice
     Public Function fGetFLDSIQ() As DataTable
         Dim SQLStr As String
         Try
-            If DBType = EnumClass.DataBaseTypeEnum.OracleDataBase Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 SQLStr = "select c.acno,c.name,e.resaddress1,e.resaddress2,e.resaddress3,e.rescity,e.respin," & _
                             " b.fldsiqrate as newRate1, 0 as newRate2,0 as newRate3,0 as newRate4,0 as newRate5, " & _
                             " 0 as newRate6,0 as newRate7, 0 as newRate8, 0 as newRate9,0 as newRate10," & _
@@ -278,7 +278,7 @@ Partial Public Class dIntAdvice
 
             mSQLStr = ""
 
-            If DBType = EnumClass.DataBaseTypeEnum.OracleDataBase Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 mSQLStr = " select c.acno,c.name,e.resaddress1,e.resaddress2,e.resaddress3,e.rescity,e.respin," & _
                             "b.plrrate as newRate1, " & _
                             " 0 as newRate2,0 as newRate3,0 as newRate4,0 as newRate5,0 as newRate6,0 as newRate7, 0 as newRate8, " & _
@@ -323,7 +323,7 @@ Partial Public Class dIntAdvice
         Try
             SQLStr = ""
 
-            If DBType = EnumClass.DataBaseTypeEnum.OracleDataBase Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 SQLStr = "select c.acno,c.name,e.resaddress1,e.resaddress2,e.resaddress3,e.rescity,e.respin," & _
                              "b.rate1 as newRate1,b.rate2 as newRate2,b.rate3 as newRate3, " & _
                              " b.rate4 as newRate4,b.rate5 as newRate5,0 as newRate6,0 as newRate7, 0 as newRate8,0 as newRate9,0 as newRate10, " & _
@@ -377,7 +377,7 @@ Partial Public Class dIntAdvice
 
             SQLStr = ""
 
-            If DBType = EnumClass.DataBaseTypeEnum.OracleDataBase Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
 
                 SQLStr = " select c.acno,c.name,e.resaddress1,e.resaddress2,e.resaddress3,e.rescity,e.respin," & _
                              "b.rate1 as newRate1,b.rate2 as newRate2,b.rate3 as newRate3, " & _
@@ -434,7 +434,7 @@ Partial Public Class dIntAdvice
             mSQLStr = ""
             ' This test is the reverse of the other methods. Only SQL Server gets the dateadd
             ' text, and every other DBType, not just Oracle, gets the NVL/rownum text.
-            If DBType = EnumClass.DataBaseTypeEnum.SQLServerDataBase Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 ' mSQLStr is empty at this point, so appending to it gives the same result as
                 ' assigning.
                 mSQLStr = mSQLStr & " select c.acno,c.name,e.resaddress1,e.resaddress2,e.resaddress3,e.rescity,e.respin," & _
@@ -612,7 +612,7 @@ Partial Public Class dIntAdvice
         Dim SQLStr As String
         Try
             SQLStr = ""
-            If DBType = EnumClass.DataBaseTypeEnum.OracleDataBase Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 SQLStr = " select c.acno,c.name,e.resaddress1,e.resaddress2,e.resaddress3,e.rescity,e.respin," & _
                             "  b.rate1 as newRate1,b.rate2 as newRate2,b.rate3 as newRate3, " & _
                             " b.rate4 as newRate4, " & _
@@ -699,7 +699,7 @@ Partial Public Class dIntAdvice
         Try
             SQLStr = ""
 
-            If DBType = EnumClass.DataBaseTypeEnum.OracleDataBase Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 SQLStr = SQLStr & " select c.acno,c.name,e.resaddress1,e.resaddress2,e.resaddress3,e.rescity,e.respin,  " & _
                                    " b.fldsiqrate as newRate1, 0 as newRate2,0 as newRate3,0 as newRate4,0 as newRate5,  " & _
                                    " 0 as newRate6,0 as newRate7, 0 as newRate8, 0 as newRate9,0 as newRate10,  " & _
@@ -774,7 +774,7 @@ Partial Public Class dIntAdvice
         Try
 
             SQLStr = ""
-            If DBType = EnumClass.DataBaseTypeEnum.OracleDataBase Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 SQLStr = SQLStr & " select c.acno,c.name,e.resaddress1,e.resaddress2,e.resaddress3,e.rescity,e.respin,  " & _
                                     " b.plrrate as newRate1,0 as newRate2,0 as newRate3,0 as newRate4,0 as newRate5,0 as newRate6,  " & _
                                     " 0 as newRate7,0 as newRate8,0 as newRate9,0 as newRate10, c.CurrencyCode,  " & _
@@ -824,7 +824,7 @@ Partial Public Class dIntAdvice
         Dim SQLStr As String
         Try
             SQLStr = ""
-            If DBType = EnumClass.DataBaseTypeEnum.OracleDataBase Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 ' inline1 holds balance rows from StartDate on and inline2 holds rows after
                 ' EndDate. The lookups below read these instead of the whole balances table.
                 SQLStr = "with inline1 as (SELECT branchcode,acno,openingbalance,trndate FROM balances " & _
@@ -897,7 +897,7 @@ Partial Public Class dIntAdvice
         End If
         Try
             SQLStr = ""
-            If DBType = EnumClass.DataBaseTypeEnum.OracleDataBase Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 ' In Oracle, ROWNUM is assigned before ORDER BY, so each sorted lookup sits in an
                 ' inline view with "rownum < 2" outside it. Merging the two levels would return an
                 ' arbitrary row, not the first one in trnDate order.
@@ -1087,7 +1087,7 @@ Partial Public Class dIntAdvice
         Dim SQLStr As String
         Try
             SQLStr = ""
-            If DBType = EnumClass.DataBaseTypeEnum.OracleDataBase Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 SQLStr = " select b.acno,b.name,c.resaddress1,c.resaddress2,c.resaddress3,c.rescity,c.respin,  " & _
                             " d.CrInterest , d.penalInterestInd,d.intfromdate,d.inttodate,   " & _
                             " (Select * from (select ClosingBalANCE from intapplieddetails d,balances e where  e.acno=d.acno  " & _

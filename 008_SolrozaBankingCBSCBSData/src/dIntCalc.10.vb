@@ -47,7 +47,7 @@ Partial Public Class dIntCalc
             ' crinterestappldate.
             dtPrdDate = getBankWorkingDate()
 
-            If DBType = EnumClass.DataBaseTypeEnum.DataBaseTypeOracle Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 ' Oracle needs a real table here. It is dropped first because CREATE TABLE AS
                 ' fails when the table already exists, and it is dropped again in Finally.
                 DropTableExist("tmpRegiondateMst", True)
@@ -77,7 +77,7 @@ Partial Public Class dIntCalc
             ExecuteQuery(sqlstring, False, 180)
             sqlstring = String.Empty
 
-            If DBType = EnumClass.DataBaseTypeEnum.DataBaseTypeOracle Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 ' On Oracle the result tables are dropped only after the region list exists.
                 ' CREATE TABLE AS would fail on a leftover table from a previous run.
                 DropTableExist(strDummyTableName, True)
@@ -192,7 +192,7 @@ Partial Public Class dIntCalc
             sqlstring = String.Empty
 
             ' To get the total final amount to be credited and total applied Tax Amount
-            If DBType = EnumClass.DataBaseTypeEnum.DataBaseTypeOracle Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 ' Grouping is per account and rate, so an account whose rate changed within
                 ' the range yields several rows. Tax is rounded per group: interest of 120.50
                 ' with itaxrate 10 gives 12.05. Through the outer join, a customer with no tax
@@ -248,7 +248,7 @@ Partial Public Class dIntCalc
             ' read from Final2.
             If blnPartyEffect Then
                 'Updating the credit interest on the accountmaster
-                If DBType = EnumClass.DataBaseTypeEnum.DataBaseTypeOracle Then
+                If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
 
 
                     If Not blnFromAcclose Then
@@ -325,7 +325,7 @@ Partial Public Class dIntCalc
             ' is computed here. Single quotes in the description are doubled so it stays one
             ' SQL literal.
             If Not blnFromAcclose And strRptDesc.Trim <> "" Then
-                If DBType = EnumClass.DataBaseTypeEnum.DataBaseTypeOracle Then
+                If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
 
                     'Insert into InterestCalcHistory table
                     sqlstring = "Insert Into InterestCalcHistory (Auto,Acno,UserInputStDate,UserInputEndDate,IntFromDate, " & _

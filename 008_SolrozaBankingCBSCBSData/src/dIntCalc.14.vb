@@ -1,7 +1,7 @@
 Imports System.Data.Common
 Imports System.Data.SqlClient
 Imports System.Data.OracleClient
-Imports iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports Solroza.Banking.CBS.Enums
 Imports iCBSData.DataTransform
 Imports Functions.VarConversion
@@ -38,7 +38,7 @@ Partial Public Class dIntCalc
                 " and c.acno=a.acno  and c.branchcode=a.branchcode group by c.acno,a.name,c.branchcode,c.brname, at.code "
                 strSQL = strSQL & " order by c.acno"
             End If
-            If DBType = EnumClass.DataBaseTypeEnum.SQLClient Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 GetDataForSBIntCalcReportNew = OpenDataTable(strSQL, "InterestCalcReport", False)
             Else
                 GetDataForSBIntCalcReportNew = OpenDataTable(strSQL, "InterestCalcReport", True)
@@ -153,7 +153,7 @@ Partial Public Class dIntCalc
     Private Function GetDataAdapter(ByVal cmd As DbCommand) As DbDataAdapter
         Try
             GetDataAdapter = New SqlDataAdapter
-            If DBType = EnumClass.DataBaseTypeEnum.SQLClient Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 GetDataAdapter = New SqlDataAdapter(DirectCast(cmd, SqlCommand))
             ElseIf DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                 GetDataAdapter = New OracleDataAdapter(DirectCast(cmd, OracleCommand))

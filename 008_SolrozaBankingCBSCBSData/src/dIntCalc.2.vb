@@ -26,7 +26,7 @@ Partial Public Class dIntCalc
 
             Dim pTODIntDailyBasis1 As Boolean = pTODIntDailyBasis
 
-            If DBType = EnumClass.DataBaseTypeEnum.OracleDB Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 If pTODIntDailyBasis1 = False And blnDailyCredit = False Then 'Not fix days,monthwise
                     strSQL = " select distinct am.acno ,am.clearbalance,am.pendingclg from accountmaster am, accounts aa,accounttypebranchparameters at where " & _
                            " am.acno = aa.acno  and aa.actype = at.code and aa.currencycode=at.currencycode and nvl(aa.Status, 0) <> 9 " & _
@@ -181,7 +181,7 @@ Partial Public Class dIntCalc
     Public Function GetTop1Bal(ByVal pForDt As Date, ByVal pdblAcNo As Double) As DataTable
         Try
             Dim strSQL As String = ""
-            If DBType = EnumClass.DataBaseTypeEnum.OracleDB Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 ' Oracle assigns rownum before ORDER BY, so the sort sits in the inner query and
                 ' rownum < 2 then keeps the earliest row.
                 strSQL = " select * from (" & dbHelper.GetSelectQuery("balances") & " where  acno = " & pdblAcNo & " and" &

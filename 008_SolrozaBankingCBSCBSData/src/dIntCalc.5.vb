@@ -10,7 +10,7 @@ Partial Public Class dIntCalc
             Optional ByVal pdblFromAcNo As Double = 0, Optional ByVal pdblToAcNo As Double = 0) As DataTable
         Try
             Dim strQuery As String = ""
-            If DBType = EnumClass.DataBaseTypeEnum.MsSql Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 strQuery = "" _
                     & " Select a.acno, '" & CDate(pApplydate).ToString(SQLDATEFORMAT(False), usCulture) & "', " _
                     & 2 & " as IntNature,  " _
@@ -124,7 +124,7 @@ Partial Public Class dIntCalc
                         & pStDate.ToString(SQLDATEFORMAT(False), usCulture) & "' order by trndate) where rownum<2)," _
                         & "(Select Openingbalance from accounts where    acno = " & pAcno & " ) )" _
                         & "as OpeningBalance from dual "
-            ElseIf DBType = EnumClass.DataBaseTypeEnum.MsSql Then
+            ElseIf DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 ' This gives the same result as the Oracle query, with top 1 in place of rownum.
                 gSQLString = " select  isnull((Select top 1 OpeningBalance from balances where acno = " & pAcno _
                         & " and TrnDate > '" _
@@ -384,7 +384,7 @@ Partial Public Class dIntCalc
         ' This Function will delete existing interestcalchistory records for new run
         Dim gSQLString As String
         Try
-            If DBType = EnumClass.DataBaseTypeEnum.MsSql Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 ' The row lock and update lock hints hold the deleted rows until the transaction
                 ' ends. The MsSql branch filters on autonew, while the other branch filters on
                 ' auto.
@@ -431,7 +431,7 @@ Partial Public Class dIntCalc
             'in case of regiondate= Bengali/Hindi..Fetch region date from Region date 
             'HERE TaxBased deductions/basic accountmaster/charges etc., are not fetched for any date
             'Rather, current values are being fecthed and presented in the report
-            If getBankNature() = EnumBankNature.Cooperative Then
+            If getBankNature() = BankNatureEnum.Cooperative Then
                 gSQLString = "select a.acno,a.name,a.branchcode,b.name as brname,a.actype,at.alphacode as acalpha,a.currencycode, " _
                             & "c.productdate,c.drawingpower,c.crproduct,c.crrate,c.crinterestamt," _
                             & "c.drproduct,c.drrate,c.drinterestamt, " _

@@ -82,7 +82,7 @@ Public Class dIntRatePickSlab
         Try
 
             sSql = ""
-            If DBType = DataBaseTypeEnum.SQL_SERVER_DB Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
 
                 sSql = " Select top 1 " & dbHelper.GetFieldNames("intratepicklmtslab", "a") & " , c.plrrate from " & _
                        " intratepicklmtslab a, intratepickcategory b, PlrRate c "
@@ -93,7 +93,7 @@ Public Class dIntRatePickSlab
                         " and '" & GetDateStringForSQL(pForDate, False) & "'  between EffFromdate and EffToDate " & _
                         " and a.defaultplrpattern = c.plrno "
 
-            ElseIf DBType = DataBaseTypeEnum.ORACLE_DB Then
+            ElseIf DBType = DataBaseTypeEnum.ORACLE Then
 
                 ' Oracle treats start position 0 in substr as 1, so this takes the first five
                 ' characters, the same as Left(..., 5) on SQL Server. RowNum < 2 then keeps only

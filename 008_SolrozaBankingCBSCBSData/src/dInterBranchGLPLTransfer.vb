@@ -539,7 +539,7 @@ Public Class dInterBranchGLPLTransfer : Inherits DataCommon
         Dim OraCmd As OracleClient.OracleCommand = Nothing
         Dim ErrorDesc As String = ""
         Try
-            If DBType = DataBaseTypeEnum.OracleDB Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
                 With pobjDB
 
                     ' The command returned here is assigned to an OracleCommand, so this path

@@ -182,7 +182,7 @@ Public Class dInwardClearingFile
         Dim strSQL As String
 
         Try
-            If DBType = DataBaseTypeEnum.ORACLE_DB Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
                 ' entrytime comes from the database server clock on both platforms, not the
                 ' client. Particulars is trimmed; ChequeAlpha is stored as given.
                 strSQL = "UPDATE InwardClearingFile SET AcNo=" & AcNo & ",Particulars ='" & Replace(mParticulars.Trim, "'", "''") & "',TerminalId = " & mTerminalId & ",ChequeAlpha='" & Replace(pChqAlpha, "'", "''") & "',entrytime=sysdate WHERE Auto=" & intAuto

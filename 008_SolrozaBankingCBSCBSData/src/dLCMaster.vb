@@ -859,7 +859,7 @@ cmdRollback:
         Dim pNextFdAcno As Long
         Try
             Select Case DBType
-                Case DataBaseTypeEnum.MsSql
+                Case DataBaseTypeEnum.SQLSERVER
                     ' acNo needs at least seven digits, or Substring throws.
                     strSql = "select isnull(max(fdacno),0) from LCMaster where substring(cast(acno as varchar),1,7)=" & acNo.ToString().Substring(0, 7)
                 Case DataBaseTypeEnum.Oracle

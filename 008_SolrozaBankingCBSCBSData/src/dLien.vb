@@ -238,12 +238,12 @@ Public Class dLien
         Try
             sCmdStr = ""
 
-            If DBType = DataBaseTypeEnum.SQLServerDB Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 sCmdStr = "Select Acno, Amount, NotingDate as Date, " & _
                            "CancelDate as Validity, LienForAccount from Lien where acno Between " & dblStAcno & " And " & dblEdAcno & _
                            " And DepositNumber Between " & intStDepNo & " And " & intEdDepNo & " And Indicator<>9 And Authorised=0 " & _
                            "Order By Acno,DepositNumber"
-            ElseIf DBType = DataBaseTypeEnum.OracleDB Then
+            ElseIf DBType = DataBaseTypeEnum.ORACLE Then
                 ' DATE is a reserved word in Oracle, so the alias must be quoted there. SQL Server
                 ' accepts it bare.
                 sCmdStr = "Select Acno, Amount, NotingDate as ""Date"", " & _
@@ -386,7 +386,7 @@ Public Class dLien
                 sCmdString = "Update LienDocuments set Authorised=1," & _
                                                 "AuthoDate='" & GetDateStringForSQL(pWorkingDate, False) & "'," & _
                                                 "AuthoNode=" & pTerminalID & "," & _
-                                                "AuthoTime=" & IIf(DBType = DataBaseTypeEnum.OracleDB, "sysdate", "getdate()") & "," & _
+                                                "AuthoTime=" & IIf(DBType = DataBaseTypeEnum.ORACLE, "sysdate", "getdate()") & "," & _
                                                 "AuthoOpr=" & pSupervisor & _
                                                 " where (authorised=0 or authorised=2) and LienAuto=" & pLienAuto & IIf(pIsCancelMode = True, " and IsForCancel=1 ", " and (IsForCancel is null or IsForCancel=0) ")
                 ExecuteQuery(sCmdString, True, 180)
@@ -397,7 +397,7 @@ Public Class dLien
                 sCmdString = "Update LienDocuments set status=9, Authorised=1," & _
                                                 "AuthoDate='" & GetDateStringForSQL(pWorkingDate, False) & "'," & _
                                                 "AuthoNode=" & pTerminalID & "," & _
-                                                "AuthoTime=" & IIf(DBType = DataBaseTypeEnum.OracleDB, "sysdate", "getdate()") & "," & _
+                                                "AuthoTime=" & IIf(DBType = DataBaseTypeEnum.ORACLE, "sysdate", "getdate()") & "," & _
                                                 "AuthoOpr=" & pSupervisor & _
                                                 " where status=0 and authorised=0 and LienAuto=" & pLienAuto & IIf(pIsCancelMode = True, " and IsForCancel=1 ", " and (IsForCancel is null or IsForCancel=0) ")
                 ExecuteQuery(sCmdString, True, 180)
@@ -405,7 +405,7 @@ Public Class dLien
                 sCmdString = "Update LienDocuments set status=0, Authorised=1," & _
                                                 "AuthoDate='" & GetDateStringForSQL(pWorkingDate, False) & "'," & _
                                                 "AuthoNode=" & pTerminalID & "," & _
-                                                "AuthoTime=" & IIf(DBType = DataBaseTypeEnum.OracleDB, "sysdate", "getdate()") & "," & _
+                                                "AuthoTime=" & IIf(DBType = DataBaseTypeEnum.ORACLE, "sysdate", "getdate()") & "," & _
                                                 "AuthoOpr=" & pSupervisor & _
                                                 " where status=9 and authorised=2 and LienAuto=" & pLienAuto & IIf(pIsCancelMode = True, " and IsForCancel=1 ", " and (IsForCancel is null or IsForCancel=0) ")
                 ExecuteQuery(sCmdString, True, 180)

@@ -59,7 +59,7 @@ Public Class dLimitReviewTrn
         Dim strsql As String
         Try
 
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE_ Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
                 strsql = "select i.Auto, l.Limitnumber,L.Amount as LimitAmount,L.ReviewFreq,L.ReviewDate,i.duedate , " & _
                        " i.duedate+" & GetIsNullForSQL() & "(l.ReviewFreq,0) as NextReviewDate from limitreviewtrn i,LimitAccount l  " & _
                         " where(i.Reveiewdate Is Null And l.acno = i.acno And nvl(l.Authorised, 0) = 0 And nvl(l.status, 0) <> 9) " & _

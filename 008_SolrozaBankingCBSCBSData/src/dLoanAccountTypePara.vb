@@ -104,7 +104,7 @@ Public Class dLoanAccountTypePara
         Dim strsql As String
 
         Try
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE_ Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
                 strsql = "select  nvl(LimitforJointMember,0) from AccounttypeLoan where actype =" & intActype & " and currencycode ='" & Replace(strCurrencyCode, "'", "''") & "'"
             Else
                 strsql = "select  isnull(LimitforJointMember,0) from AccounttypeLoan where actype =" & intActype & " and currencycode ='" & Replace(strCurrencyCode, "'", "''") & "'"
@@ -166,7 +166,7 @@ Public Class dLoanAccountTypePara
 
         Try
 
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE_ Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
                 strsql = "select  nvl(IsGoldMaxplus,0) from AccounttypeLoan where actype =" & intActype & " and currencycode ='" & Replace(strCurrencyCode, "'", "''") & "'"
             Else
                 strsql = "select  isnull(IsGoldMaxplus,0) from AccounttypeLoan where actype =" & intActype & " and currencycode ='" & Replace(strCurrencyCode, "'", "''") & "'"
@@ -201,7 +201,7 @@ Public Class dLoanAccountTypePara
 
         Try
 
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE_ Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
                 strsql = "select  nvl(IsReceivablePartyDebit,0) from AccounttypeLoan where actype =" & intActype & " and currencycode ='" & Replace(strCurrencyCode, "'", "''") & "'"
             Else
                 strsql = "select  isnull(IsReceivablePartyDebit,0) from AccounttypeLoan where actype =" & intActype & " and currencycode ='" & Replace(strCurrencyCode, "'", "''") & "'"
@@ -239,7 +239,7 @@ Public Class dLoanAccountTypePara
 
         Try
 
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE_ Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
                 strsql = "select  nvl(drintapplyperiod,0) from AccounttypeLoan where actype =" & intActype & " and currencycode ='" & Replace(strCurrencyCode, "'", "''") & "'"
             Else
                 strsql = "select  isnull(drintapplyperiod,0) from AccounttypeLoan where actype =" & intActype & " and currencycode ='" & Replace(strCurrencyCode, "'", "''") & "'"
@@ -267,7 +267,7 @@ Public Class dLoanAccountTypePara
 
         Try
 
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE_ Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
                 ' The flag is read from the RestrictUnAuthoCrEntry column, and only a stored 1
                 ' restricts.
                 strsql = "select  nvl(RestrictUnAuthoCrEntry,0) from AccounttypeLoan where actype =" & intActype & " and currencycode ='" & Replace(strCurrencyCode, "'", "''") & "'"

@@ -1042,7 +1042,7 @@ recalculate:
                 End If
 
                 rsQueueRow("CorrAuthorised") = 1
-                If pAuthoId = EnumClass.TransactionPassRejectEnum.Authorise Then
+                If pAuthoId = EnumClass.TransactionPassRejectEnum.Pass Then
                     rsQueueRow("CorrStatus") = 0
                 Else
                     ' CorrStatus is 0 when authorised and 9 when rejected. CorrAuthorised is 1 in

@@ -45,13 +45,13 @@ Public Class dLockUnLockInterestRate
             Dim sSelQry As String
             If lockUnLock = 1 Then
                 ' Oracle has no TOP, so the row limit uses rownum and NVL stands in for IsNull.
-                If DBType = EnumClass.DataBaseTypeEnum.OracleDB Then
+                If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                     sSelQry = "Select " & GetFieldNames(TableName) & " From LockUnLockInterestRate where AcNo= " & pAcNo & " and NVL(status,0)<>9 and rownum <= 1 order by auto desc"
                 Else
                     sSelQry = "Select top 1 " & GetFieldNames(TableName) & " From LockUnLockInterestRate where AcNo= " & pAcNo & " and IsNull(status,0)<>9 order by auto desc"
                 End If
             Else
-                If DBType = EnumClass.DataBaseTypeEnum.OracleDB Then
+                If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                     sSelQry = "Select " & GetFieldNames(TableName) & " From LockUnLockInterestRate where AcNo= " & pAcNo & " and NVL(status,0)=0 and NVL(Authorised,0)=1 and rownum <= 1 order by auto desc"
                 Else
                     sSelQry = "Select top 1 " & GetFieldNames(TableName) & " From LockUnLockInterestRate where AcNo= " & pAcNo & " and IsNull(status,0)=0 and isnull(Authorised,0)=1 order by auto desc"
@@ -72,7 +72,7 @@ Public Class dLockUnLockInterestRate
     Public Overloads Function GetRecordByAcNo(ByVal pAcNo As Long) As DataTable
         Try
             Dim sSelQry As String
-            If DBType = EnumClass.DataBaseTypeEnum.OracleDB Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 sSelQry = "Select " & GetFieldNames(TableName) & " From LockUnLockInterestRate where AcNo= " & pAcNo & " and rownum <= 1 order by auto desc"
             Else
                 sSelQry = "Select top 1 " & GetFieldNames(TableName) & " From LockUnLockInterestRate where AcNo= " & pAcNo & " order by auto desc"
@@ -91,13 +91,13 @@ Public Class dLockUnLockInterestRate
         Try
             Dim sSelQry As String
             If lockUnLock = 1 Then
-                If DBType = EnumClass.DataBaseTypeEnum.OracleDB Then
+                If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                     sSelQry = "Select " & GetFieldNames(TableName) & " From LockUnLockInterestRate where AcNo= " & pAcNo & " and NVL(status,0)<>9 and NVL(Authorised,0)=0 and rownum <= 1 order by auto desc"
                 Else
                     sSelQry = "Select top 1 " & GetFieldNames(TableName) & " From LockUnLockInterestRate where AcNo= " & pAcNo & " and IsNull(status,0)=0 and isnull(Authorised,0)=0 order by auto desc"
                 End If
             Else
-                If DBType = EnumClass.DataBaseTypeEnum.OracleDB Then
+                If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                     sSelQry = "Select " & GetFieldNames(TableName) & " From LockUnLockInterestRate where AcNo= " & pAcNo & " and NVL(status,0)=0 and NVL(Authorised,0)=1 and rownum <= 1 order by auto desc"
                 Else
                     'Here we are checking the status is 2 and authroised is 0 this is because,otherwise the data is not comming

@@ -83,7 +83,7 @@ Public Class dLocker
     Public Function GetAvailableLockers(ByRef pBranchCode As Integer) As DataTable
         Dim sSQL As String
         Try
-            If DBType = DataBaseTypeEnum.Sybase Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 ' Sybase STR right-justifies the number in a padded field, so LTRIM is needed to
                 ' avoid "A-        12".
                 sSQL = "SELECT LockerType + '-' + LTRIM(STR(LockerNumber)) AS LockerNo From Locker where Status = 0 and BranchCode = " & pBranchCode & " Order By LockerType,LockerNumber"
@@ -110,7 +110,7 @@ Public Class dLocker
     Public Function GetAllotedLockers(ByRef pBranchCode As Integer) As DataTable
         Dim sSQL As String
         Try
-            If DBType = DataBaseTypeEnum.Sybase Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 sSQL = "SELECT LockerType + '-' + LTRIM(STR(LockerNumber)) AS LockerNo From Locker where  IsNull(Status,0) <> 9 and BranchCode = " & pBranchCode & " Order By LockerType,LockerNumber"
             ElseIf DBType = DataBaseTypeEnum.Oracle Then
                 sSQL = "SELECT LockerType || '-' || LTRIM(To_Char(LockerNumber)) AS LockerNo From Locker where   nvl(Status,0) <> 9 and BranchCode = " & pBranchCode & " Order By LockerType,LockerNumber"
@@ -160,21 +160,21 @@ Public Class dLocker
 
             Select Case pAuthoType
                 Case 1
-                    If DBType = DataBaseTypeEnum.Sybase Then
+                    If DBType = DataBaseTypeEnum.SQLSERVER Then
                         LockerList = "SELECT l.LockerType + '-' + LTRIM(STR(l.LockerNumber)) AS LockerNo, l.Description,u.Alphacode as Opr From Locker l,users u where IsNull(l.Status,0) <> 9 and isnull(l.Authorised,0) = 0 And l.BranchCode = " & pBranchCode & " and u.code = l.operator"
 
                     ElseIf DBType = DataBaseTypeEnum.Oracle Then
                         LockerList = "SELECT l.LockerType || '-' || LTRIM(To_Char(l.LockerNumber)) AS LockerNo, l.Description,u.Alphacode as Opr From Locker l,users u where nvl(l.Status,0) <> 9 and nvl(l.Authorised,0) = 0 And l.BranchCode = " & pBranchCode & " and u.code = l.operator"
                     End If
                 Case 2
-                    If DBType = DataBaseTypeEnum.Sybase Then
+                    If DBType = DataBaseTypeEnum.SQLSERVER Then
                         LockerList = "SELECT l.LockerType + '-' + LTRIM(STR(l.LockerNumber)) AS LockerNo, l.Description, l.Acno ,u.Alphacode as Opr From Locker l ,users u where isnull(l.Authorised,0) = 1 and l.Status = 1 and l.AllotAuthorised = 0 And l.BranchCode = " & pBranchCode & " and u.code = l.allotoperator "
 
                     ElseIf DBType = DataBaseTypeEnum.Oracle Then
                         LockerList = "SELECT l.LockerType || '-' || LTRIM(To_Char(l.LockerNumber)) AS LockerNo, l.Description, l.Acno ,u.Alphacode as Opr From Locker l ,users u where nvl(l.Authorised,0) = 1 and l.Status = 1 and l.AllotAuthorised = 0 And l.BranchCode = " & pBranchCode & " and u.code = l.allotoperator "
                     End If
                 Case 3
-                    If DBType = DataBaseTypeEnum.Sybase Then
+                    If DBType = DataBaseTypeEnum.SQLSERVER Then
                         LockerList = "SELECT l.LockerType + '-' + LTRIM(STR(l.LockerNumber)) AS LockerNo, l.Description, l.Acno ,u.Alphacode as Opr From Locker l ,users u where isnull(l.Authorised,0) = 1 " & _
                                      "and l.Status = 2 and l.SurrAuthorised = 0 And l.BranchCode = " & pBranchCode & " " & _
                                      "and u.code = l.surroperator"
@@ -184,14 +184,14 @@ Public Class dLocker
                                      "and u.code = l.surroperator"
                     End If
                 Case 4
-                    If DBType = DataBaseTypeEnum.Sybase Then
+                    If DBType = DataBaseTypeEnum.SQLSERVER Then
                         LockerList = "SELECT l.LockerType + '-' + LTRIM(STR(l.LockerNumber)) AS LockerNo, l.Description ,u.Alphacode as Opr From Locker  l ,users u where IsNull(l.Status,0) <> 9 and l.Authorised = 2 And l.BranchCode = " & pBranchCode & " and u.code = l.operator"
 
                     ElseIf DBType = DataBaseTypeEnum.Oracle Then
                         LockerList = "SELECT l.LockerType || '-' || LTRIM(To_Char(l.LockerNumber)) AS LockerNo, l.Description ,u.Alphacode as Opr From Locker  l ,users u where nvl(l.Status,0) <> 9 and l.Authorised = 2 And l.BranchCode = " & pBranchCode & " and u.code = l.operator"
                     End If
                 Case 5
-                    If DBType = DataBaseTypeEnum.Sybase Then
+                    If DBType = DataBaseTypeEnum.SQLSERVER Then
                         LockerList = "SELECT l.LockerType + '-' + LTRIM(STR(l.LockerNumber)) AS LockerNo, l.Description ,u.Alphacode as Opr From Locker l ,users u where l.Status = 9 and l.Authorised = 0 And l.BranchCode = " & pBranchCode & " and u.code = l.operator"
 
                     ElseIf DBType = DataBaseTypeEnum.Oracle Then
@@ -219,7 +219,7 @@ Public Class dLocker
         Dim LockerList As String
         Try
 
-            If DBType = DataBaseTypeEnum.Sybase Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 LockerList = "Select l.Acno, rtrim(LockerType) + '-' + rtrim(LockerNumber) as LockerNo, Rent, RentPaid, RentPaidDate, RentDueDate, LastOperationDate, Period, LockerType, LockerNumber, AllotedDate  from Locker L, Accounts A Where a.acno = l.acno and l.Authorised = 1 and l.Status = 1 and customernumber = " & pAcno
 
             ElseIf DBType = DataBaseTypeEnum.Oracle Then
@@ -481,7 +481,7 @@ Public Class dLocker
         Dim iRes As Integer
         Try
 
-            If DBType = DataBaseTypeEnum.Sybase Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 ExecuteQuery("delete from LockerHistory  where trndate = '" & GetDateStringForSQL(mtrndate, False) & "'", True, 180)
                 ' Values go in by position in the column list, so the aliases below (Allotement,
                 ' Surrunderd) do not need to match the column names.

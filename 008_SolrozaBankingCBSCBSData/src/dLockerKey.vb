@@ -29,7 +29,7 @@ Public Class dLockerKey
             If rs.Rows.Count <> 0 Then
                 ' On Oracle, Auto comes from sequence SEQ_LockerKey and only the first row gets
                 ' it. On SQL Server, Auto is not set here.
-                If DBType = EnumClass.DataBaseTypeEnum.OracleDB Then
+                If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                     rs.Rows(0)("Auto") = GetNextSequenceValue("SEQ_LockerKey")
                 End If
             End If

@@ -184,7 +184,7 @@ Public Class dMBUserMaster : Inherits DataCommon
     ''' </summary>
     Public Function AddInIBPinGenerateHistory(ByVal pPinType As String, ByVal pCustId As Integer, ByVal pUserID As String, ByVal pOldPassWord As String, ByVal pNewPassword As String, ByVal pGenerateDateTime As Date, ByVal pWorkingDate As Date, ByVal pOpr As Integer, ByVal pNode As Integer, ByVal pClientIP As String) As Boolean
         Try
-            If DBType = EnumClass.DataBaseTypeEnum.ITZOracle Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 ExecuteQuery("Insert Into IBPinGenerateHistory (Auto,PinType,CustId,UserID,OldPin,NewPin,GenerateTime,WorkingDate,Oprerator,TerminalID,ClientIP) Values (seq_ibpingeneratehistory.NEXTVAL,'" & SqlQuote(pPinType) & "'," & pCustId & ",'" & SqlQuote(pUserID) & "','" & SqlQuote(pOldPassWord) & "','" & SqlQuote(pNewPassword) & "',to_date('" & GetDateStringForSQL(pGenerateDateTime, False) & " " & TimeOfDay.ToString("HH:mm:ss") & "','dd-mon-yyyy hh24:mi:ss'),'" & pWorkingDate.ToString("dd/MMM/yyyy") & "'," & pOpr & "," & pNode & ",'" & SqlQuote(pClientIP) & "')", True, 180)
             Else
                 ExecuteQuery("Insert Into IBPinGenerateHistory (PinType,CustId,UserID,OldPin,NewPin,GenerateTime,WorkingDate,Oprerator,TerminalID,ClientIP) Values ('" & SqlQuote(pPinType) & "'," & pCustId & ",'" & SqlQuote(pUserID) & "','" & SqlQuote(pOldPassWord) & "','" & SqlQuote(pNewPassword) & "','" & pGenerateDateTime.ToString("dd/MMM/yyyy") & " " & TimeOfDay.ToString("HH:mm:ss") & "','" & pWorkingDate.ToString("dd/MMM/yyyy") & "'," & pOpr & "," & pNode & ",'" & SqlQuote(pClientIP) & "')", True, 180)
@@ -200,7 +200,7 @@ Public Class dMBUserMaster : Inherits DataCommon
     ''' </summary>
     Public Function AddInIBPinPrintHistory(ByVal pPinType As String, ByVal pCustId As Integer, ByVal pUserID As String, ByVal pPrintDateTime As Date, ByVal pWorkingDate As Date, ByVal pOpr As Integer, ByVal pNode As Integer, ByVal pClientIP As String) As Boolean
         Try
-            If DBType = EnumClass.DataBaseTypeEnum.ITZOracle Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 ExecuteQuery("Insert Into IBPinPrintHistory (Auto,PinType,CustId,UserID,PrintTime,WorkingDate,Oprerator,TerminalID,ClientIP) Values (SEQ_IBPINPRINTHISTORY.NEXTVAL,'" & SqlQuote(pPinType) & "'," & pCustId & ",'" & SqlQuote(pUserID) & "',to_date('" & GetDateStringForSQL(pPrintDateTime, False) & " " & TimeOfDay.ToString("HH:mm:ss") & "','dd-mon-yyyy hh24:mi:ss'),'" & pWorkingDate.ToString("dd/MMM/yyyy") & "'," & pOpr & "," & pNode & ",'" & SqlQuote(pClientIP) & "')", True, 180)
             Else
                 ExecuteQuery("Insert Into IBPinPrintHistory (PinType,CustId,UserID,PrintTime,WorkingDate,Oprerator,TerminalID,ClientIP) Values ('" & SqlQuote(pPinType) & "'," & pCustId & ",'" & SqlQuote(pUserID) & "','" & pPrintDateTime.ToString("dd/MMM/yyyy") & " " & TimeOfDay.ToString("HH:mm:ss") & "','" & pWorkingDate.ToString("dd/MMM/yyyy") & "'," & pOpr & "," & pNode & ",'" & SqlQuote(pClientIP) & "')", True, 180)

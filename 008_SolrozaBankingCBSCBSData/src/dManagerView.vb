@@ -38,7 +38,7 @@ Public Class dManagerView : Inherits DataCommon
                 DropTableExist(stD1, True)
                 DropTableExist(stD2, True)
                 DropTableExist(stD4, True)
-            ElseIf DBType = EnumClass.DataBaseTypeEnum.MSSQLServer Then
+            ElseIf DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 ' The # prefix makes these SQL Server local temp tables tied to the connection.
                 ' They are not dropped first; the Finally block closes the connection instead.
                 stD1 = "#TempTab1" & pUserID & pTerminalId
@@ -233,7 +233,7 @@ Public Class dManagerView : Inherits DataCommon
                 If stD1 <> "" Then DropTableExist(stD1, True)
                 If stD2 <> "" Then DropTableExist(stD2, True)
                 If stD4 <> "" Then DropTableExist(stD4, True)
-            ElseIf DBType = EnumClass.DataBaseTypeEnum.MSSQLServer Then
+            ElseIf DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 cnClose()
             End If
         End Try
@@ -1184,7 +1184,7 @@ Public Class dManagerView : Inherits DataCommon
                                    & " NPAReceivableGLAcno Numeric(15,0) Null, TotNPAReceivable Numeric(19,4) Null, NPAReceivableGLBalance Numeric(19,4) Null,  PrintNPAReceivable Numeric(1) Default 0," _
                                    & " InsuranceChgReceivableGLAcno Numeric(15,0) Null, TotInsuranceChgReceivable Numeric(19,4) Null, InsChgReceivableGLBal Numeric(19,4) Null,  PrintInsuranceChgReceivable Numeric(1) Default 0) "
 
-            ElseIf DBType = EnumClass.DataBaseTypeEnum.MSSQLServer Then
+            ElseIf DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 ' The leading # makes this a connection-local temp table. Every statement that
                 ' touches it below passes False to keep the same connection open until the Finally
                 ' block.
@@ -1204,7 +1204,7 @@ Public Class dManagerView : Inherits DataCommon
             DropTableExist(GLHeadtable, True)
 
 
-            If DBType = EnumClass.DataBaseTypeEnum.MSSQLServer Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 ' False keeps the connection that owns the # table. Closing it here would discard
                 ' the table before rows are written.
                 ExecuteQuery(stsql, False, 180)
@@ -1264,7 +1264,7 @@ Public Class dManagerView : Inherits DataCommon
             & "where GLaccountnumber > 0 and (A.basetype between 1 and 10 or A.code = 2) And A.GLAccountNumber=B.Acno"
 
             stsql = stsql + " order by GLaccountnumber"
-            If DBType = EnumClass.DataBaseTypeEnum.MSSQLServer Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 rsGLAcs = OpenDataTable(stsql, TableName, False)
                 stRemit = "select AccountCode as Glaccountnumber from remitparameters  where  type = 5  order by GLaccountnumber"
                 rsRemit = OpenDataTable(stRemit, TableName, False)
@@ -1328,7 +1328,7 @@ Public Class dManagerView : Inherits DataCommon
                     & " and TrnDate < '" & GetDateStringForSQL(pWorkingDate, False) & "'"
                 End If
 
-                If DBType = EnumClass.DataBaseTypeEnum.MSSQLServer Then
+                If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     rsPayOrder = OpenDataTable(stGLPLAc_Yearly, "", False)
                 Else
                     rsPayOrder = OpenDataTable(stGLPLAc_Yearly, "", True)
@@ -1340,7 +1340,7 @@ Public Class dManagerView : Inherits DataCommon
             Else
 
                 For Each drGLAcs As DataRow In rsGLAcs.Rows
-                    If DBType = EnumClass.DataBaseTypeEnum.MSSQLServer Then
+                    If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                         rsAcType = OpenDataTable("Select * from AccountType where GLAccountNumber = " & drGLAcs("GLAccountNumber") & " and (basetype between 1 and 10 or code = 2)", "", False)
                     Else
                         rsAcType = OpenDataTable("Select * from AccountType where GLAccountNumber = " & drGLAcs("GLAccountNumber") & " and (basetype between 1 and 10 or code = 2)", "", True)
@@ -1432,7 +1432,7 @@ Public Class dManagerView : Inherits DataCommon
                             If (pBranchCode <> 9999 And pBranchCode > 0) Then
                                 stsql = stsql & " and D.BranchCode=" & pBranchCode
                             End If
-                            If DBType = EnumClass.DataBaseTypeEnum.MSSQLServer Then
+                            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                                 rsSubRptOD = OpenDataTable(stsql, TableName, False)
                             Else
                                 rsSubRptOD = OpenDataTable(stsql, TableName, True)
@@ -1633,7 +1633,7 @@ Public Class dManagerView : Inherits DataCommon
                                 End If
                             End If
 
-                            If DBType = EnumClass.DataBaseTypeEnum.MSSQLServer Then
+                            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                                 rsSubRptOD = OpenDataTable(stsql, TableName, False)
                             Else
                                 rsSubRptOD = OpenDataTable(stsql, TableName, True)
@@ -1747,7 +1747,7 @@ Public Class dManagerView : Inherits DataCommon
                     ' On SQL Server the write-back and both lookups keep the connection open. The
                     ' # work table and snapshots live only on that connection and are still needed
                     ' by the next GL account.
-                    If DBType = EnumClass.DataBaseTypeEnum.MSSQLServer Then
+                    If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                         UpdateDataTableOpenConn(OtBlRs)
                         ' GL side of the tally comes from the ledger, not from the subsidiary rows
                         ' above.

@@ -2,7 +2,7 @@ Option Strict On
 Option Explicit On
 
 
-Imports Solroza.Banking.CBS.iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 
 ''' <summary>
 ''' Reads and writes the MenuList_Net menu tree and its per-language names and shortcut (alpha)

@@ -81,7 +81,7 @@ Public Class dNewDate
             End If
             ExecuteQuery(sqlStr, True, TransactionTimeOut)
 
-            If DBType = DataBaseTypeEnum.SQL_Server Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 sqlStr = " update dailytransactions set crdr = 3 " & _
                         " from dailytransactions d, fritranstrn f " & _
                         "  Where d.branchcode = f.branchcode and d.Auto = f.Auto" & _
@@ -136,7 +136,7 @@ Public Class dNewDate
             End If
             lDataTable = Nothing
 
-            If DBType = DataBaseTypeEnum.SQL_Server Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 Dim tmpsql As String
                 ' clearbalance = opening balance + this scroll's amounts with CrDr below 4 − this
                 ' scroll's amounts with CrDr above 3. Example: opening 1000, a CrDr 3 copy of 250
@@ -186,7 +186,7 @@ Public Class dNewDate
             CurDate = WorkingDate.ToString("yyyymmdd")
             PrevDate = PreviousDate.ToString("yyyymmdd")
             TrnDate = GetDateStringForSQL(WorkingDate, True)
-            If DBType = DataBaseTypeEnum.SQL_Server Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 mSql = " update accounts set openingbalance = isnull(g.clearbalance, 0) + " & _
                        "isnull(g.pendingclg, 0) from glpl g where accounts.acno = g.acno "
             ElseIf DBType = DataBaseTypeEnum.Oracle Then
@@ -197,7 +197,7 @@ Public Class dNewDate
             ' with nulls as 0. Example: 5000 + 200 = 5200.
             ExecuteQuery(mSql, True, TransactionTimeOut)
 
-            If DBType = DataBaseTypeEnum.SQL_Server Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 mSql = " update accounts set openingbalance = isnull(g.clearbalance, 0) + isnull(g.pendingclg, 0) " & _
                         " + isnull(g.penalaccumulatedint, 0) + isnull(g.accumulatedint, 0) " & _
                         " from accountmaster g where accounts.acno = g.acno "
@@ -223,7 +223,7 @@ Public Class dNewDate
             ' The snapshots are taken after the opening balances are rolled, so they hold the new
             ' openings. SQL Server runs the four copies and the deposittrn delete as one batch.
             ' The Oracle branch issues one statement per call.
-            If DBType = DataBaseTypeEnum.SQL_Server Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 mSql = " select *, " & TrnDate & " currenttrndate" & _
                        " into [dbo].[glpl" & CurDate & "] from glpl " & _
                        " select *, " & TrnDate & " currenttrndate into [dbo].[accounts" & CurDate & "]" & _
@@ -280,7 +280,7 @@ Public Class dNewDate
     Public Function GetRecordsForTDLinkDeposit() As DataTable
         Try
             Dim sqlstr As String
-            If DBType = DataBaseTypeEnum.SQL_Server Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 sqlstr = "select isnull(a.clearbalance, 0) rbal, t.*, aty.minimumamount, aty.multipleofamount from tdlink t, accountmaster a, accounts aa, accounttype aty " & _
                          "Where aty.Code = aa.AcType And t.Acno = a.Acno And t.Acno = aa.Acno And IsNull(TDLinkAccount, 0) <> 0 " & _
                          "And IsNull(a.ClearBalance, 0) > IsNull(BalanceOver, 0) And IsNull(aa.Status, 0) < 5 and isnull(t.IsFlexiAuthorised,0) = 1 order by t.acno "
@@ -305,7 +305,7 @@ Public Class dNewDate
     Public Function GetRecordsForLienDeposit(ByVal WorkingDate As Date) As DataTable
         Try
             Dim sqlstr As String
-            If DBType = DataBaseTypeEnum.SQL_Server Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 sqlstr = " select dp.* from depositmaster dp, accounttype at, lien l," & _
                          " accountmaster am, accounts aa where dp.scheme = at.code and aa.currencycode=at.currencycode and dp.acno = l.acno" & _
                          " and dp.depositnumber = l.depositnumber and l.lienforaccount = am.acno And dp.Acno = aa.Acno" & _
@@ -337,7 +337,7 @@ Public Class dNewDate
     Public Function GetRecordsForFDAutoRenewal(ByVal WorkingDate As Date) As DataTable
         Try
             Dim sqlstr As String
-            If DBType = DataBaseTypeEnum.SQL_Server Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 sqlstr = "Select dp.* from depositmaster dp, accounttype at,Accounts a  " & _
                         "where dp.acno = a.acno And dp.scheme = at.code And a.actype = at.code  and a.currencycode=at.currencycode and " & _
                         " ((isnull(RenewDepositAfterMaturity,0)<>0 and dateadd(d,RenewDepositAfterMaturity,maturitydate) <= '" & _
@@ -427,7 +427,7 @@ Public Class dNewDate
     Public Function GetRecordsForMultipleCredit(ByVal AcnoID As Double, ByVal DepNo As Short) As DataTable
         Try
             Dim sqlstr As String
-            If DBType = DataBaseTypeEnum.SQL_Server Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 sqlstr = " select * from interestpaymentdetail where isnull(paytoacno, 0) <> 0 and" & _
                          " isnull(status, 0) <> 9 and isnull(intmat, 0) = 1 and acno = " & _
                          AcnoID & " and depositnumber = " & DepNo & _
@@ -807,7 +807,7 @@ Public Class dNewDate
         Dim ChkRenwalLastDays As String
         Try
             Dim bankWorkDate As Date
-            If DBType = DataBaseTypeEnum.SQL_Server Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 objParam.GetDPChekingDetails(CheckDPCharges, CheckStockCharges, ChkLastDays)
                 bankWorkDate = objParam.getBankWorkingDate()
                 ' With DP charges checked, a limit row counts only while renewal date +
@@ -1213,7 +1213,7 @@ Public Class dNewDate
         Dim strSql As String
         Try
             Dim crIntApplDate As Date = CDate(pCrIntApplDate)
-            If DBType = DataBaseTypeEnum.SQL_Server Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 strSql = "update am set am.crinterest=0,taxoncrint=0,am.crinterestappldate='" & crIntApplDate.ToString(SQLDATEFORMAT(False)) & _
                          "' from accounts a,accountmaster am,accounttypebranchparameters ab" & _
                          " where a.Acno = am.Acno And a.BranchCode = ab.BranchCode And a.AcType = ab.Code and a.currencycode=ab.currencycode and isnull(ab.todoption,0)=5 and a.basetype in (2) and isnull(a.status,0)<>9 "
@@ -1822,7 +1822,7 @@ Public Class dNewDate
         Try
             ' Only SQL Server builds the lists. Any other database returns True with nothing
             ' written.
-            If DBType <> DataBaseTypeEnum.SQL_Server Then
+            If DBType <> DataBaseTypeEnum.SQLSERVER Then
                 Return True
             End If
             ' Overdue = (due principle + interest + charges + penal) − (received principle +

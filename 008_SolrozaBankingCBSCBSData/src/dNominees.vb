@@ -266,10 +266,10 @@ Public Class dNominees
                     ExecuteQuery("Update Nominees Set Status=9 where acno=" & pAcNo)
                 End If
 
-                ExecuteQuery("Update IBNominees Set ReqStatus=1, ReqSupervisor=" & pSpr & ",ReqProcessTime=" & IIf(DBType = DataBaseTypeEnum.Oracle9i, "sysdate", "getdate()") & " where (ReqStatus is null or ReqStatus = 0) and acno=" & pAcNo)
+                ExecuteQuery("Update IBNominees Set ReqStatus=1, ReqSupervisor=" & pSpr & ",ReqProcessTime=" & IIf(DBType = DataBaseTypeEnum.ORACLE, "sysdate", "getdate()") & " where (ReqStatus is null or ReqStatus = 0) and acno=" & pAcNo)
 
             Else
-                ExecuteQuery("Update IBNominees Set ReqStatus=9, ReqSupervisor=" & pSpr & ",ReqProcessTime=" & IIf(DBType = DataBaseTypeEnum.Oracle9i, "sysdate", "getdate()") & " where (ReqStatus is null or ReqStatus = 0) and acno=" & pAcNo)
+                ExecuteQuery("Update IBNominees Set ReqStatus=9, ReqSupervisor=" & pSpr & ",ReqProcessTime=" & IIf(DBType = DataBaseTypeEnum.ORACLE, "sysdate", "getdate()") & " where (ReqStatus is null or ReqStatus = 0) and acno=" & pAcNo)
             End If
             Return True
         Catch ex As Exception

@@ -408,7 +408,7 @@ Partial Public Class dPRTProcess
                     ' on several dates in the period appears on several certificate lines.
                     sSQL.Append(" group by m.acno,trndate ")
                     ExecuteQuery(sSQL.ToString, True, 180)
-                Case EnumClass.DataBaseTypeEnum.MSSQL
+                Case EnumClass.DataBaseTypeEnum.SQLSERVER
                     ' A '#' table is a local temporary table, visible only to the session that
                     ' created it. The select below must run on the same connection, and
                     ' closing that connection in Finally removes the table.
@@ -451,7 +451,7 @@ Partial Public Class dPRTProcess
                     ' On Oracle the work table is dropped here whether the select succeeded or
                     ' not.
                     DropTableExist(mTmpTable, True)
-                Case EnumClass.DataBaseTypeEnum.MSSQL
+                Case EnumClass.DataBaseTypeEnum.SQLSERVER
                     cnClose()
             End Select
         End Try

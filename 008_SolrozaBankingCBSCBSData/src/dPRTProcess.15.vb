@@ -57,7 +57,7 @@ Partial Public Class dPRTProcess
                     ' filters.
                     sel = "select c.title,c.code as custno,c.resaddress1,c.resaddress2,c.resaddress3,c.rescity,c.respin,c.resphone1,c.resphone2," & " at.alphacode,a.acno,a.name,a.openingdate,ln.principle,l1.intamount,0 as prinamount, a.CurrencyCode,am.ClearBalance,TotalRecAmt " & " from accounts a,accounttype at,loandetails ln,customer c,AccountMaster am, " & " (select m.acno," & GetIsNullForSQL() & "(sum(case when m.type = 21 then m.amount else 0 end),0) as intamount,SUM(m.amount) as TotalRecAmt" & " from " & TrnJoinTableName & " m,loandetails l   " & " where l.acno between " & pStAcNo & " and " & pEnAcno & " and m.acno=l.acno  and m.crdr>3 and " & GetIsNullForSQL() & "(m.status,0)=0 and m.authorised=1" & " and m.trndate between '" & CDate(pStDate).ToString(SQLDATEFORMAT(False)) & "' and '" & CDate(pEnDate).ToString(SQLDATEFORMAT(False)) & "'" & " group by m.acno) l1" & " where a.acno = ln.acno and a.acno = l1.acno and a.actype=at.code " & " and UPPER(a.currencycode) = UPPER(at.currencycode)  and a.acno = am.acno and l1.acno = am.acno " & " and a.customernumber=c.code"
                 End If
-            ElseIf DBType = EnumClass.DataBaseTypeEnum.ORACLE_DB Then 
+            ElseIf DBType = EnumClass.DataBaseTypeEnum.ORACLE Then 
                 ' The Oracle query takes the first later Balances row with rownum < 2 outside an
                 ' ordered subquery. The order by must stay inside the subquery, or rownum would
                 ' pick a row before sorting.
@@ -202,7 +202,7 @@ Partial Public Class dPRTProcess
             sel = " select distinct t.DailyAuto,t.PartiCulars,t.TrnDate, a.acno,a.Name, t.TrnAmount,t.ModifiedCommCharges as CharegsAMount ,t.CommChargesNo , "
             ' to_char turns Description into character data so it matches the 'Loan Type' literal
             ' in the second union part.
-            If DBType = EnumClass.DataBaseTypeEnum.ORACLE_DB Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 sel = sel & " (select to_char(Description) from chargesmaster where ChargesNo =  t.CommChargesNo) ChargesType, "
             Else
                 sel = sel & " (select Description from chargesmaster where ChargesNo =  t.CommChargesNo) ChargesType, "

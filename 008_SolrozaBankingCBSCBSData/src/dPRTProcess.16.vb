@@ -3,7 +3,7 @@ Imports iCBSLoan.LoanClass
 Imports Solroza.Banking.BaseApplication
 Imports Solroza.Banking.CBS.LoanClass
 Imports Solroza.Banking.BaseApplication.Functions
-Imports Solroza.Banking.CBS.CBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports iCBSSQL.OracleServer.SQLClass
 
 Partial Public Class dPRTProcess

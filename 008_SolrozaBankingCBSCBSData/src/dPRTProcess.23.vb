@@ -54,7 +54,7 @@ Partial Public Class dPRTProcess
                          " and a.customernumber=c.code"
 
 
-            ElseIf DBType = DataBaseTypeEnum.OracleDB Then
+            ElseIf DBType = DataBaseTypeEnum.ORACLE Then
                 ' This is the Oracle form of the same fallback. rownum < 2 over the ordered inner
                 ' query takes the earliest later row, as Top 1 does in the other branch.
                 GenSql = "select c.title,c.code as custno,c.resaddress1,c.resaddress2,c.resaddress3,c.rescity,c.respin,c.resphone1,c.resphone2," &

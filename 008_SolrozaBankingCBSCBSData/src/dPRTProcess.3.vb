@@ -77,7 +77,7 @@ Partial Public Class dPRTProcess
             ' example, WorkingDate 10th with rows on the 12th and 15th uses the 12th's opening
             ' balance.
             If BalDate <> WorkingDate Then
-                If DBType = DataBaseTypeEnum.SQL Then
+                If DBType = DataBaseTypeEnum.SQLSERVER Then
                     ' If no later balances row exists, ISNULL falls back to a.Openingbalance.
                     SQL = "select a.customernumber,a.name,'" & WorkingDate & "' as Baldate, " & _
                     "c.resaddress1, c.resaddress2, c.resaddress3, C.rescity, c.resPin,c.office,c.resphone1,c.cellphone, " & _

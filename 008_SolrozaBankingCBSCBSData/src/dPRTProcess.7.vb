@@ -25,7 +25,7 @@ Partial Public Class dPRTProcess
             ' The extra regional-date columns exist only for multi-currency banks that show a
             ' second date. The same string goes into both halves of each UNION ALL, so the column
             ' count stays equal on both sides.
-            If pBankNature = EnumBankNature.MultiCurrency Then
+            If pBankNature = BankNatureEnum.MultiCurrency Then
                 If mShowSecondDate Then
                     If PType = 1 Then
                         ' For PType 1, only the transaction date is converted, so the cash query
@@ -80,11 +80,11 @@ Partial Public Class dPRTProcess
                 SqlTxt.Append(" where d.trndate ='" & GetDateStringForSQL(CDate(StDate), False) & "'  and d.status  = 0  ")
                 ' FINO banks skip the PrintVoucher check, so vouchers already printed are returned
                 ' again.
-                SqlTxt.Append(" and d.TransactionCode = " & pBranchCode & IIf(pBankNature = EnumBankNature.FINO, "", "  and " + GetIsNullForSQL() + "(d.PrintVoucher,0) <> 1 "))
+                SqlTxt.Append(" and d.TransactionCode = " & pBranchCode & IIf(pBankNature = BankNatureEnum.FINO, "", "  and " + GetIsNullForSQL() + "(d.PrintVoucher,0) <> 1 "))
                 ' A null Authorised counts as 0. Commission vouchers of type CABC_COMMISSION are
                 ' never listed.
                 SqlTxt.Append(" and " + GetIsNullForSQL() + "(a.Authorised,0) = 0  and vouchertype <> " & EnumTransactionFromType.CABC_COMMISSION & SqlSClause & " ")
-                If getBankNature() = EnumBankNature.Petroleum Then
+                If getBankNature() = BankNatureEnum.Petroleum Then
                     ' Petroleum banks also allow type 11, and they require either vouchertakenfrom
                     ' 13 or a crdr of 1 or 4.
                     SqlTxt.Append(" and d.Type<26 and (d.Type  in (select code from transactiontype where cash =1) or d.type=11) and  (d.vouchertakenfrom = 13 or (d.vouchertakenfrom <> 13 and (d.crdr =1 or d.crdr =4)))")
@@ -110,7 +110,7 @@ Partial Public Class dPRTProcess
                 SqlTxt.Append(" Left Outer Join  trnCrossCurrency t On d.AcNo = t.acno and a.acno = t.acno  and c.acno = t.acno  ")
                 SqlTxt.Append(" and d.auto = t.dailyAuto and d.TrnDate = t.TrnDate and d.TransactionCode = t.TransactionCode ")
                 SqlTxt.Append(" where d.trndate ='" & GetDateStringForSQL(CDate(StDate), False) & "'  and d.status  = 0 and d.Type<26 and d.Type  in (select code from transactiontype where transfer =1)  ")
-                SqlTxt.Append(" and d.TransactionCode = " & pBranchCode & IIf(pBankNature = EnumBankNature.FINO, "", "  and " + GetIsNullForSQL() + "(d.PrintVoucher,0) <> 1 "))
+                SqlTxt.Append(" and d.TransactionCode = " & pBranchCode & IIf(pBankNature = BankNatureEnum.FINO, "", "  and " + GetIsNullForSQL() + "(d.PrintVoucher,0) <> 1 "))
                 ' Funds-transfer rows are excluded here. A rate of 1 qualifies only for nostro
                 ' accounts.
                 SqlTxt.Append(" and " + GetIsNullForSQL() + "(a.Authorised,0) = 0 and " + GetIsNullForSQL() + "(D.FundsTrf,0) = 0 and (" + GetIsNullForSQL() + "(d.CurrencyRate,0) <> 1 OR d.Acno in (select NostroGLAcno from Currency)) " & SqlSClause & " ) d  ")
@@ -133,10 +133,10 @@ Partial Public Class dPRTProcess
                 SqlTxt.Append(" Left Outer Join  trnCrossCurrency t On d.AcNo = t.acno and a.acno = t.acno  and c.acno = t.acno  ")
                 SqlTxt.Append(" and d.auto = t.dailyAuto and d.TrnDate = t.TrnDate and d.TransactionCode = t.TransactionCode ")
                 SqlTxt.Append(" where d.trndate ='" & GetDateStringForSQL(CDate(StDate), False) & "'  and d.status  = 0 and d.Type<26  and d.Type  in (select code from transactiontype where transfer =1)  ")
-                If getBankNature() = EnumBankNature.Petroleum Then
+                If getBankNature() = BankNatureEnum.Petroleum Then
                     SqlTxt.Append(" and ( d.vouchertakenfrom <> 13 or (d.vouchertakenfrom = 13 and d.CashierOption in (12,13)) ) ")
                 End If
-                SqlTxt.Append(" and d.TransactionCode = " & pBranchCode & IIf(pBankNature = EnumBankNature.FINO, "", "  and " + GetIsNullForSQL() + "(d.PrintVoucher,0) <> 1 "))
+                SqlTxt.Append(" and d.TransactionCode = " & pBranchCode & IIf(pBankNature = BankNatureEnum.FINO, "", "  and " + GetIsNullForSQL() + "(d.PrintVoucher,0) <> 1 "))
                 ' Whole batches that have any leg with crdr 1 or 4 on this date are left out of
                 ' the transfer list.
                 SqlTxt.Append(" and d.tdbatchnumber not in (Select tdbatchnumber from " & tblname & " where trndate=d.trndate and crdr in (1,4) )")
@@ -158,10 +158,10 @@ Partial Public Class dPRTProcess
                 SqlTxt.Append(" Left Outer Join  trnCrossCurrency t On d.AcNo = t.acno and a.acno = t.acno  and c.acno = t.acno  ")
                 SqlTxt.Append(" and d.auto = t.dailyAuto and d.TrnDate = t.TrnDate and d.TransactionCode = t.TransactionCode ")
                 SqlTxt.Append(" where d.trndate ='" & GetDateStringForSQL(CDate(StDate), False) & "'  and d.status  = 0 and d.Type<26  and d.Type  in (select code from transactiontype where transfer =1) ")
-                If getBankNature() = EnumBankNature.Petroleum Then
+                If getBankNature() = BankNatureEnum.Petroleum Then
                     SqlTxt.Append(" and ( d.vouchertakenfrom <> 13 or (d.vouchertakenfrom = 13 and d.CashierOption in (12,13)) ) ")
                 End If
-                SqlTxt.Append(" and d.TransactionCode = " & pBranchCode & IIf(pBankNature = EnumBankNature.FINO, "", "  and " + GetIsNullForSQL() + "(d.PrintVoucher,0) <> 1 "))
+                SqlTxt.Append(" and d.TransactionCode = " & pBranchCode & IIf(pBankNature = BankNatureEnum.FINO, "", "  and " + GetIsNullForSQL() + "(d.PrintVoucher,0) <> 1 "))
                 SqlTxt.Append(" and d.tdbatchnumber not in (Select tdbatchnumber from " & tblname & " where trndate=d.trndate and crdr in (1,4) )")
                 ' This half takes rates other than 1. Here the scroll filter sits inside the
                 ' derived table.

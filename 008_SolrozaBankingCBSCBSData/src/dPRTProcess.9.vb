@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 
 Imports System.Text
-Imports iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports Solroza.Banking.CBS.Common.MastEnums
 Partial Public Class dPRTProcess
     Inherits clsCommon

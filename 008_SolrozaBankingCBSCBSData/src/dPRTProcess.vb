@@ -1,7 +1,7 @@
 #Region "Imports"
 Imports iCBSData.basGeneral
 Imports iCBSFunc.clsCommon
-Imports iCBSENUMS
+Imports Solroza.Banking.CBS.Enums
 Imports CrystalDecisions.Shared
 Imports CrystalDecisions.CrystalReports.Engine
 #End Region

@@ -67,7 +67,7 @@ Public Class dPassBook
             ' Rows come out by date, with printed rows before unprinted ones on the same date,
             ' then by auto and voucher number. Only the OTDB form names the sort columns without
             ' the d. and p. aliases.
-            If DBType = Enums.DataBaseTypeEnum.OTDB Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
                 SqlQuery = strQuery & "Order by TrnDate,Printed desc,auto,VoucherNumber"
             Else
                 SqlQuery = strQuery & "Order by d.TrnDate,p.Printed desc,d.auto,d.VoucherNumber"

@@ -69,7 +69,7 @@ Public Class dPassingLevel
         GetList = Nothing
 
         Try
-            If intListOpt = Enums.myListOptions.CodeList Then
+            If intListOpt = Enums.EnumClass.myListOptions.CodeList Then
                 Dim strSQL As String = "SELECT  DISTINCT Code FROM LevelDesc ORDER BY Code"
                 GetList = OpenDataTable(strSQL, TableName, True)
             Else
@@ -165,21 +165,21 @@ Public Class dPassingLevel
             ' Each enum value maps to a column name in passinglevel_net. A value not listed here
             ' leaves the name empty, and the statement then fails and is rethrown.
             Select Case Transtype
-                Case Enums.TransLevelLimitList.CreditCash
+                Case Enums.EnumClass.TransLevelLimitList.CreditCash
                     strTranstype = "CreditCash"
-                Case Enums.TransLevelLimitList.CreditClearing
+                Case Enums.EnumClass.TransLevelLimitList.CreditClearing
                     strTranstype = "CreditClearing"
-                Case Enums.TransLevelLimitList.CreditTransfer
+                Case Enums.EnumClass.TransLevelLimitList.CreditTransfer
                     strTranstype = "CreditTransfer"
-                Case Enums.TransLevelLimitList.DebitCash
+                Case Enums.EnumClass.TransLevelLimitList.DebitCash
                     strTranstype = "DebitCash"
-                Case Enums.TransLevelLimitList.DebitClearing
+                Case Enums.EnumClass.TransLevelLimitList.DebitClearing
                     strTranstype = "DebitClearing"
-                Case Enums.TransLevelLimitList.DebitTransfer
+                Case Enums.EnumClass.TransLevelLimitList.DebitTransfer
                     strTranstype = "DebitTransfer"
-                Case Enums.TransLevelLimitList.AgainstClearing
+                Case Enums.EnumClass.TransLevelLimitList.AgainstClearing
                     strTranstype = "AgainstClearing"
-                Case Enums.TransLevelLimitList.OverDrawn
+                Case Enums.EnumClass.TransLevelLimitList.OverDrawn
                     strTranstype = "OverDrawn"
             End Select
             strSql = "select " & GetIsNullForSQL() & "(p." & strTranstype & ",0) from users u inner join passinglevel_net p on  u.currencycode=p.currencycode and u.passinglevel=p.code and  u.code= " & intUserCode & " and p.branchgrade= " & shtBranchGrade & ""
@@ -205,7 +205,7 @@ Public Class dPassingLevel
         Dim strSql, strTranstype As String
         Try
 
-            If pTransType = Enums.TransactionNatureEnum.Credit Then
+            If pTransType = Enums.EnumClass.TransactionNatureEnum.Credit Then
                 strTranstype = "CreditCashThreshold"
             Else
                 strTranstype = "DebitCashThreshold"
@@ -375,7 +375,7 @@ Public Class dPassingLevel
     Public Sub InsertIntoStaffSalaryApproval(ByVal sFileName As String, ByVal pApprovalOpr As Integer, ByVal pApprovalNode As Integer, ByVal shStatus As Short)
         Dim strSql As String
         Try
-            If DBType = Enums.DataBaseTypeEnum.OTDB Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
                 strSql = " insert into StaffsalaryApproval (SalaryFileName,ApprovedOpr,ApprovedNode,ApprovedDateTime,Status) " & _
                                                            " values (N'" & (sFileName & "").Replace("'", "''") & "'," & pApprovalOpr & "," & pApprovalNode & ",sysdate," & shStatus & ")"
             Else

@@ -911,7 +911,7 @@ Public Class dPickList
         Try
             Dim dStat As New dStatistics
             Dim m1 As myListOptions = myListOptions.Statics
-            Dim m2 As spStatictics = spStatictics.stLimitNature
+            Dim m2 As iEnumClass.spStatictics = iEnumClass.spStatictics.LimitNature
             GetLimitNature = dStat.GetList(m1, m2)
 
             ' Columns are renamed by position so callers can read "Code" and "Description"
@@ -929,7 +929,7 @@ Public Class dPickList
             If mActype = 0 Then
                 Dim dStat As New dStatistics
                 Dim m1 As myListOptions = myListOptions.Statics
-                Dim m2 As spStatictics = spStatictics.stSecurityNature
+                Dim m2 As iEnumClass.spStatictics = iEnumClass.spStatictics.SecurityNature
                 GetSecurityNature = dStat.GetList(m1, m2)
 
                 GetSecurityNature.Columns(0).ColumnName = "Code"

@@ -240,7 +240,7 @@ Public Class dPointerTransactions
     Public Function GetDayEndListForCancelSQUAREOFF(ByVal pBranchCode As Integer, ByVal pWorkingDate As Date) As DataTable
         Try
             Dim strQuery As String
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.dbOracle Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
                 ' RemBrGateWayAcno is the account of the linked cancel entry at the remitting
                 ' branch, or null when there is none. The subquery must find at most one row, or
                 ' the statement fails.

@@ -36,7 +36,7 @@ Public Class dRTGSOutTransactions
             Dim sql As String
             sql = "select r.*,a.name as dracname," & GetIsNullForSQL() & "(ar.name,'') as RefAcName,"
 
-            If DBType = DataBaseTypeEnum.OraClient Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
                 ' Each bank detail is null-replaced with '' before joining. The combined bankname
                 ' therefore always has six parts separated by '|'. Oracle joins text with || and
                 ' the other engine with +.
@@ -219,7 +219,7 @@ Public Class dRTGSOutTransactions
             ' test. A 13-character value is matched exactly. Any other length is matched on the
             ' last nine characters of BranchRefNo.
             If Len(Trim(Str(pBranchReNo))) <> 13 Then
-                If DBType = DataBaseTypeEnum.OraClient Then
+                If DBType = DataBaseTypeEnum.ORACLE Then
                     Sql = " select * from rtgsouttransactions where substr(BranchRefNo,-9) = rpad(trim(cast(" & pBranchReNo & " as char(9))),9,'0')"
                 Else
                     Sql = " select * from rtgsouttransactions where right(BranchRefNo,9) = Right('000000000' + rtrim(ltrim(convert(char(9)," & pBranchReNo & "))),9)"
@@ -384,9 +384,9 @@ Public Class dRTGSOutTransactions
                    " (Select HolidayDate from RTGSHolidayMaster where status  = 0 and  HolidayDate  = '" & GetDateStringForSQL(pWorkingDate, False) & "') as HolidayDate, " & _
                    " (Select RTGSType from RTGSHolidayMaster where status  = 0 and  HolidayDate  = '" & GetDateStringForSQL(pWorkingDate, False) & "') as HolidayType, " & _
                    " (SELECT case " & GetIsNullForSQL() & "(ChargeCode,'') when '' then '' else "
-            If DBType = DataBaseTypeEnum.SQLClient Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 strSql = strSql & " cast(ChargesNo as varchar) +'^'+ ChargeCode End As ChargesPattern "
-            ElseIf DBType = DataBaseTypeEnum.OraClient Then
+            ElseIf DBType = DataBaseTypeEnum.ORACLE Then
                 strSql = strSql & " cast(ChargesNo as varchar) ||'^'|| ChargeCode End As ChargesPattern "
             End If
 

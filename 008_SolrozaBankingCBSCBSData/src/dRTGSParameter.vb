@@ -41,7 +41,7 @@ Public Class dRTGSParameter
             If dt.Rows.Count <> 0 Then
                 ' On Oracle every row in the table gets a new Auto value from SEQ_RTGSPARAMETER,
                 ' not only added rows. On other databases Auto is left as set.
-                If DBType = Enums.EnumClass.DataBaseTypeEnum.OracleDb Then
+                If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
                     For Each dtRow As DataRow In dt.Rows
                         dtRow("Auto") = GetNextSequenceValue("SEQ_RTGSPARAMETER")
                     Next

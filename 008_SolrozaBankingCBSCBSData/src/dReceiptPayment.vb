@@ -271,12 +271,12 @@ Public Class dReceiptPayment
     ''' </summary>
     Public Overloads Function GetLastNo1(ByVal pRefNo As String, ByVal pCurrencyDate As Date, ByVal pType As String, _
                                          ByVal TableName As String, _
-                                         Optional ByVal UpdateMode As DataUpdateEnum = DataUpdateEnum.AddNew) As Double
+                                         Optional ByVal UpdateMode As DataUpdateEnum = DataUpdateEnum.Insert) As Double
         Dim dtAutoNo As DataTable = New DataTable
         Dim strsql As String = ""
 
         Try
-            If UpdateMode = DataUpdateEnum.Edit Then
+            If UpdateMode = DataUpdateEnum.Update Then
                 If TableName = DtlTableName Then
                     strsql = "select " & GetIsNullForSQL() & "(max(SrNo),0) as SrNo from " & TableName & _
                              " where upper(RefNo) <> '" & SqlText(pRefNo.ToUpper) & "'" & _

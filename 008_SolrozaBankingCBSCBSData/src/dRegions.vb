@@ -49,7 +49,7 @@ Public Class dRegions : Inherits DataCommon
     Try
       ' SQL Server uses the Region_GetList procedure; Oracle builds the query inline. Any other
       ' database type returns an empty table.
-      If Me.DBType = EnumClass.DataBaseTypeEnum.SQL Then
+      If Me.DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
         rsTemp = RunSPReturnRS("Region_GetList", _
            New Object() {New Object() {"@Option", DbType.Int16, 2, intListOpt}})
       ElseIf Me.DBType = EnumClass.DataBaseTypeEnum.ORACLE Then

@@ -152,7 +152,7 @@ Public Class dRemarks : Inherits DataCommon
         Dim topValue, auxtable As String
         auxtable = ""
         Try
-            If Me.DBType = EnumClass.DataBaseTypeEnum.SQL Then
+            If Me.DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 ' The temp table name combines time, a random number and the terminal id, so
                 ' concurrent runs do not collide.
                 auxtable = "#nofrillacs" & Now.ToString("hhmmss") & Int(Rnd() * 1000) & TerminalId

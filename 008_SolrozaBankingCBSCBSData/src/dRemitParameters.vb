@@ -50,7 +50,7 @@ Public Class dRemitParameters
                 End If
                 ' Only one row is wanted. SQL Server limits with TOP 1. Oracle appends RowNum < 2
                 ' to the WHERE clause, so the Oracle branch adds " where " or " and " before it.
-                If DBType = EnumClass.DataBaseTypeEnum.SQL Then
+                If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     Str = "select top 1 " & dbHelper.GetFieldNames(TableName) & " from RemitParameters " & sCondition
                 ElseIf DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                     Str = "select " & dbHelper.GetFieldNames(TableName) & " from RemitParameters "
@@ -158,7 +158,7 @@ Public Class dRemitParameters
     Public Function GetRecordScheduletypeMst(ByVal RemitType As EnumClass.RemittanceParam, ByVal intCrDr As Integer, Optional ByRef sQuery As Object = Nothing) As DataTable
         Try
             Dim Str As String
-            If DBType = EnumClass.DataBaseTypeEnum.SQL Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 ' The flags come back as 'Y' or 'N'. A null instrumenttype is treated as 0.
                 Str = "select Alphacode,Description," _
                        & "case OrgCr when 1 then 'Y' Else 'N' end as OrgCr," _
@@ -195,7 +195,7 @@ Public Class dRemitParameters
         Try
 
             Str = ""
-            If DBType = EnumClass.DataBaseTypeEnum.SQL Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 Str = "select isnull(ProtectionNoAtPrint,0) from RemitParameters where type=5 "
                 If acNo > 0 Then
                     Str = Str & "and accountcode =" & acNo

@@ -173,7 +173,7 @@ Public Partial Class dSTRCashTransfer
                                     ' Only crdr below 4 is copied. Every later query over
                                     ' tmptable therefore sees codes 1-3 only.
                                     ExecuteQuery("Create table tmptable as select * from CashTrnView where crdr < 4  and acno between " & pFAcno & " and " & pTAcno, True, 180)
-                                Case DataBaseTypeEnum.SQLZero
+                                Case DataBaseTypeEnum.SQLSERVER
                                     ExecuteQuery("Select * into tmptable  from CashTrnView where crdr < 4  and acno between " & pFAcno & " and " & pTAcno, True, 180)
                                     ' These indexes cover the trndate, acno and type/status
                                     ' filters applied next.

@@ -180,7 +180,7 @@ Public Class dSignatures
                 If Tablename <> "" Then
                     DropTableExist(Tablename, True)
                 End If
-            ElseIf DBType = DataBaseTypeEnum.SQLBase Then
+            ElseIf DBType = DataBaseTypeEnum.SQLSERVER Then
                 cnClose()
             End If
 
@@ -311,7 +311,7 @@ Public Class dSignatures
                 If Tablename <> "" Then
                     DropTableExist(Tablename, True)
                 End If
-            ElseIf DBType = DataBaseTypeEnum.SQLBase Then
+            ElseIf DBType = DataBaseTypeEnum.SQLSERVER Then
                 cnClose()
             End If
             blnUseSignServer = False
@@ -462,7 +462,7 @@ Public Class dSignatures
                     ' Oracle stores the empty string as NULL, so a comparison with '' there is
                     ' never true. The Oracle form therefore uses a single space as the
                     ' placeholder for a missing EmpCode.
-                    If DBType = DataBaseTypeEnum.SQLBase Then
+                    If DBType = DataBaseTypeEnum.SQLSERVER Then
                         strSQL = "Select a.* from Signatures a " & _
                         " Where " & GetIsNullForSQL() & "(a.Authorised,0) = 0 and " & _
                         GetIsNullForSQL() & "(a.CustNo,0)<>0 and " & GetIsNullForSQL() & "(a.EmpCode,'')='' and " & _
@@ -475,7 +475,7 @@ Public Class dSignatures
                     End If
 
                 Case 2  'Signatories Photo / Sign
-                    If DBType = DataBaseTypeEnum.SQLBase Then
+                    If DBType = DataBaseTypeEnum.SQLSERVER Then
                         ' sign and photo come back as empty strings, so this list carries no
                         ' image data.
                         strSQL = "Select a.Branchcode, a.custno, a.acno, a.signatoriesno, a.operator as userid, " & _
@@ -494,7 +494,7 @@ Public Class dSignatures
                     End If
 
                 Case 3  'LOANIVM
-                    If DBType = DataBaseTypeEnum.SQLBase Then
+                    If DBType = DataBaseTypeEnum.SQLSERVER Then
                         ' Case 3 compares UserID with '' here but with 0 in the Oracle form.
                         strSQL = "Select a.* from Signatures a  " & _
                         " Where " & GetIsNullForSQL() & "(a.Authorised,0) = 0 and " & _
@@ -508,7 +508,7 @@ Public Class dSignatures
                     End If
 
                 Case 4       'Signature Module
-                    If DBType = DataBaseTypeEnum.SQLBase Then
+                    If DBType = DataBaseTypeEnum.SQLSERVER Then
                         strSQL = "Select a.Branchcode, a.custno, a.acno, a.signatoriesno, a.operator as userid, " & _
                             "a.name, '' as sign, '' as photo, a.operator, a.supervisor, a.authorised, a.nodeid, a.authoriseddatetime, a.status,a.EmpCode" & _
                         " from Signatures a  " & _

@@ -1,6 +1,6 @@
 Option Explicit On
 
-Imports iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 
 Public Class dSimpleInterestMaster
     Inherits DataCommon

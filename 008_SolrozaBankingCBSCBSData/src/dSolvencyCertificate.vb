@@ -1,6 +1,6 @@
 Option Explicit On
 
-Imports iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports System.Data.OracleClient
 
 Public Class dSolvencyCertificate

@@ -3,32 +3,32 @@ Imports Solroza.Banking.Utilities
 
 Public Class dStatistics : Inherits DataCommon
     Protected Const gModuleName As String = "Solroza.Banking.CBS.CBSData.dStatistics"
-    Public Function GetRecord(ByVal StatCode As EnumClass.spStatictics, ByVal Code As Short, Optional ByRef sQuery As Object = Nothing, Optional ByVal langId As String = "") As DataTable
+    Public Function GetRecord(ByVal StatCode As iEnumClass.spStatictics, ByVal Code As Short, Optional ByRef sQuery As Object = Nothing, Optional ByVal langId As String = "") As DataTable
         Try
 
             Dim TblName As String, sQry As String
             If IsNothing(sQuery) = True Then
-                If StatCode = EnumClass.spStatictics.StateMaster Or StatCode = EnumClass.spStatictics.RejectReasonMaster OrElse
-                    StatCode = EnumClass.spStatictics.IBBillPayCompany OrElse StatCode = EnumClass.spStatictics.IBFeesPayInstitution OrElse
-                    StatCode = EnumClass.spStatictics.IBInsuranceCompany OrElse StatCode = EnumClass.spStatictics.IBPilgrim OrElse
-                    StatCode = EnumClass.spStatictics.LoanGuarantee OrElse StatCode = EnumClass.spStatictics.PatternMaster OrElse
-                    StatCode = EnumClass.spStatictics.IBCConditions OrElse
-                    StatCode = EnumClass.spStatictics.Designation OrElse StatCode = EnumClass.spStatictics.RoleOfCustomer OrElse
-                    StatCode = EnumClass.spStatictics.ClassificationMst OrElse StatCode = EnumClass.spStatictics.Gender OrElse
-                    StatCode = EnumClass.spStatictics.MaritalStatus OrElse StatCode = EnumClass.spStatictics.FateStatus OrElse
-                    StatCode = EnumClass.spStatictics.SocialStatus OrElse StatCode = EnumClass.spStatictics.Residency OrElse
-                    StatCode = EnumClass.spStatictics.Employment OrElse StatCode = EnumClass.spStatictics.EducationLevel OrElse
-                    StatCode = EnumClass.spStatictics.PostalCodes OrElse StatCode = EnumClass.spStatictics.LegalForm OrElse
-                    StatCode = EnumClass.spStatictics.BusinessStatus OrElse StatCode = EnumClass.spStatictics.IndustrySector OrElse
-                    StatCode = EnumClass.spStatictics.NegativeStatus OrElse StatCode = EnumClass.spStatictics.NoOfEmployees OrElse
-                    StatCode = EnumClass.spStatictics.TransferStatus OrElse StatCode = EnumClass.spStatictics.TypeOfContract OrElse
-                    StatCode = EnumClass.spStatictics.PurposeOfFinancing OrElse StatCode = EnumClass.spStatictics.TypeOfPaymentPeriod OrElse
-                    StatCode = EnumClass.spStatictics.CollateralType OrElse StatCode = EnumClass.spStatictics.NegativeStatusOfContract OrElse
-                    StatCode = EnumClass.spStatictics.PhaseOfContract OrElse StatCode = EnumClass.spStatictics.ContractStatus OrElse
-                    StatCode = EnumClass.spStatictics.CIBILRelation OrElse StatCode = EnumClass.spStatictics.CIBILCurrency OrElse
-                    StatCode = EnumClass.spStatictics.FundSupporter Then
+                If StatCode = iEnumClass.spStatictics.StateMaster Or StatCode = iEnumClass.spStatictics.RejectReasonMaster OrElse
+                    StatCode = iEnumClass.spStatictics.IBBillPayCompany OrElse StatCode = iEnumClass.spStatictics.IBFeesPayInstitution OrElse
+                    StatCode = iEnumClass.spStatictics.IBInsuranceCompany OrElse StatCode = iEnumClass.spStatictics.IBPilgrim OrElse
+                    StatCode = iEnumClass.spStatictics.LoanGuarantee OrElse StatCode = iEnumClass.spStatictics.PatternMaster OrElse
+                    StatCode = iEnumClass.spStatictics.IBCConditions OrElse
+                    StatCode = iEnumClass.spStatictics.Designation OrElse StatCode = iEnumClass.spStatictics.RoleOfCustomer OrElse
+                    StatCode = iEnumClass.spStatictics.Classification OrElse StatCode = iEnumClass.spStatictics.Gender OrElse
+                    StatCode = iEnumClass.spStatictics.MaritalStatus OrElse StatCode = iEnumClass.spStatictics.FateStatus OrElse
+                    StatCode = iEnumClass.spStatictics.SocialStatus OrElse StatCode = iEnumClass.spStatictics.Residency OrElse
+                    StatCode = iEnumClass.spStatictics.Employment OrElse StatCode = iEnumClass.spStatictics.EducationLevel OrElse
+                    StatCode = iEnumClass.spStatictics.PostalCodes OrElse StatCode = iEnumClass.spStatictics.LegalForm OrElse
+                    StatCode = iEnumClass.spStatictics.BusinessStatus OrElse StatCode = iEnumClass.spStatictics.IndustrySector OrElse
+                    StatCode = iEnumClass.spStatictics.NegativeStatus OrElse StatCode = iEnumClass.spStatictics.NoOfEmployees OrElse
+                    StatCode = iEnumClass.spStatictics.TransferStatus OrElse StatCode = iEnumClass.spStatictics.TypeOfContract OrElse
+                    StatCode = iEnumClass.spStatictics.PurposeOfFinancing OrElse StatCode = iEnumClass.spStatictics.TypeOfPaymentPeriod OrElse
+                    StatCode = iEnumClass.spStatictics.CollateralType OrElse StatCode = iEnumClass.spStatictics.NegativeStatusOfContract OrElse
+                    StatCode = iEnumClass.spStatictics.PhaseOfContract OrElse StatCode = iEnumClass.spStatictics.ContractStatus OrElse
+                    StatCode = iEnumClass.spStatictics.CIBILRelation OrElse StatCode = iEnumClass.spStatictics.CIBILCurrency OrElse
+                    StatCode = iEnumClass.spStatictics.FundSupporter Then
                     sQry = dbHelper.GetSelectQuery(TableName(StatCode)) + " WHERE Code = " & CInt(Code) & IIf(langId = "", "", " and 1 = 1")
-                ElseIf StatCode = EnumClass.spStatictics.DirectChargesMaster Then
+                ElseIf StatCode = iEnumClass.spStatictics.DirectChargesMaster Then
                     sQry = dbHelper.GetSelectQuery(TableName(StatCode)) + " WHERE ChargesNo = " & CInt(Code) & IIf(langId = "", "", " and 1 = 1")
                 Else
                     sQry = dbHelper.GetSelectQuery(TableName(StatCode)) + " WHERE Code = " & CInt(Code) & IIf(langId = "", "", " and upper(LangId)='" + langId.Trim().ToUpper().Replace("'", "''") + "'")
@@ -43,22 +43,22 @@ Public Class dStatistics : Inherits DataCommon
         End Try
     End Function
 
-    Public Function InsertUpdateRecord(ByRef StatCode As EnumClass.spStatictics, ByRef rs As DataTable, ByVal pEnUS As Integer, ByVal pCode As Integer) As Boolean
+    Public Function InsertUpdateRecord(ByRef StatCode As iEnumClass.spStatictics, ByRef rs As DataTable, ByVal pEnUS As Integer, ByVal pCode As Integer) As Boolean
         Try
             Dim mCode As Double, mRow As DataRow
             If pEnUS = 0 AndAlso pCode = 0 Then
                 If rs.Columns.Contains("LangId") Then
                     If GetRecordLang(StatCode, 0, "EN-US").Rows.Count = 0 Then
-                        If StatCode = EnumClass.spStatictics.FDRatePattern Then
+                        If StatCode = iEnumClass.spStatictics.FDRatePattern Then
                             mCode = GetAutoNo(StatCode, True)
-                        ElseIf StatCode = EnumClass.spStatictics.StateMaster Then
+                        ElseIf StatCode = iEnumClass.spStatictics.StateMaster Then
                             mCode = GetAutoNo(StatCode, True)
                         Else
                             mCode = GetAutoNo(StatCode, True)
                         End If
                         For Each mRow In rs.Rows
                             If mRow.RowState = DataRowState.Added Then
-                                If StatCode = EnumClass.spStatictics.DirectChargesMaster Then
+                                If StatCode = iEnumClass.spStatictics.DirectChargesMaster Then
                                     mRow("ChargesNo") = mCode
                                     mRow("Auto") = mCode
                                 Else
@@ -74,7 +74,7 @@ Public Class dStatistics : Inherits DataCommon
 
             End If
             Select Case StatCode
-                Case EnumClass.spStatictics.Category, EnumClass.spStatictics.Vehicle, EnumClass.spStatictics.Education, EnumClass.spStatictics.IBBillPayCompany, EnumClass.spStatictics.IBFeesPayInstitution, EnumClass.spStatictics.IBPilgrim, EnumClass.spStatictics.IBInsuranceCompany, EnumClass.spStatictics.LoanGuarantee
+                Case iEnumClass.spStatictics.Category, iEnumClass.spStatictics.Vehicle, iEnumClass.spStatictics.Education, iEnumClass.spStatictics.IBBillPayCompany, iEnumClass.spStatictics.IBFeesPayInstitution, iEnumClass.spStatictics.IBPilgrim, iEnumClass.spStatictics.IBInsuranceCompany, iEnumClass.spStatictics.LoanGuarantee
                     mCode = GetAutoNo(StatCode, True)
                     For Each mRow In rs.Rows
                         If mRow.RowState = DataRowState.Added AndAlso mRow.Table.Columns.Contains("Code") Then
@@ -82,7 +82,7 @@ Public Class dStatistics : Inherits DataCommon
                         End If
                         mCode = mCode + 1
                     Next
-                Case EnumClass.spStatictics.FDRatePattern, EnumClass.spStatictics.SecurityNature, EnumClass.spStatictics.Religion, EnumClass.spStatictics.Caste, EnumClass.spStatictics.SourceOfFund, EnumClass.spStatictics.AcPurpose, EnumClass.spStatictics.TransferReason, EnumClass.spStatictics.AccountClosingReason, EnumClass.spStatictics.ProfitSharing, EnumClass.spStatictics.KPIFactor, EnumClass.spStatictics.LifeStyle, EnumClass.spStatictics.RatioAnalysis, EnumClass.spStatictics.PatternMaster, EnumClass.spStatictics.IBCConditions
+                Case iEnumClass.spStatictics.FDRatePattern, iEnumClass.spStatictics.SecurityNature, iEnumClass.spStatictics.Religion, iEnumClass.spStatictics.Caste, iEnumClass.spStatictics.SourceOfFund, iEnumClass.spStatictics.AcPurpose, iEnumClass.spStatictics.TransferReason, iEnumClass.spStatictics.AccountClosingReason, iEnumClass.spStatictics.ProfitSharing, iEnumClass.spStatictics.KPIFactor, iEnumClass.spStatictics.LifeStyle, iEnumClass.spStatictics.RatioAnalysis, iEnumClass.spStatictics.PatternMaster, iEnumClass.spStatictics.IBCConditions
                     If pEnUS = 0 AndAlso pCode = 0 Then
                         For Each mRow In rs.Rows
                             If mRow.Table.Columns.Contains("Code") Then
@@ -121,7 +121,7 @@ savedata:
             Throw basGen.VSTLError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
-    Public Function GetList(ByRef pListOption As EnumClass.myListOptions, ByRef StatCode As EnumClass.spStatictics, Optional ByVal criteria As String = "") As DataTable
+    Public Function GetList(ByRef pListOption As EnumClass.myListOptions, ByRef StatCode As iEnumClass.spStatictics, Optional ByVal criteria As String = "") As DataTable
         Try
             Dim sQry As String = ""
             Dim strJoinPart As String = String.Empty
@@ -131,46 +131,46 @@ savedata:
 
             If pListOption = EnumClass.myListOptions.LO_ForEditing Then
 
-                If StatCode = EnumClass.spStatictics.StateMaster Or StatCode = EnumClass.spStatictics.DirectorMaster Then
+                If StatCode = iEnumClass.spStatictics.StateMaster Or StatCode = iEnumClass.spStatictics.DirectorMaster Then
                     If criteria = "" Then
                         sQry = "SELECT Code FROM " & TableName(StatCode)
                     Else
                         sQry = "SELECT Code FROM " & TableName(StatCode) + " WHERE 1=1 " + criteria
                     End If
 
-                ElseIf StatCode = EnumClass.spStatictics.DirectChargesMaster Then
+                ElseIf StatCode = iEnumClass.spStatictics.DirectChargesMaster Then
                     sQry = "SELECT ChargesNo FROM " & TableName(StatCode) & " WHERE 1=1 "
 
-                ElseIf StatCode = EnumClass.spStatictics.AccountRecoverMaster Then
+                ElseIf StatCode = iEnumClass.spStatictics.AccountRecoverMaster Then
                     sQry = "SELECT EmployeeCode as Code FROM " & TableName(StatCode) & " WHERE 1=1 "
 
-                ElseIf StatCode = EnumClass.spStatictics.RejectReasonMaster Or StatCode = EnumClass.spStatictics.Designation OrElse
-                    StatCode = EnumClass.spStatictics.RoleOfCustomer OrElse
-                    StatCode = EnumClass.spStatictics.ClassificationMst OrElse StatCode = EnumClass.spStatictics.Gender OrElse
-                    StatCode = EnumClass.spStatictics.MaritalStatus OrElse StatCode = EnumClass.spStatictics.FateStatus OrElse
-                    StatCode = EnumClass.spStatictics.SocialStatus OrElse StatCode = EnumClass.spStatictics.Residency OrElse
-                    StatCode = EnumClass.spStatictics.Employment OrElse StatCode = EnumClass.spStatictics.EducationLevel OrElse
-                    StatCode = EnumClass.spStatictics.PostalCodes OrElse StatCode = EnumClass.spStatictics.LegalForm OrElse
-                    StatCode = EnumClass.spStatictics.BusinessStatus OrElse StatCode = EnumClass.spStatictics.IndustrySector OrElse
-                    StatCode = EnumClass.spStatictics.NegativeStatus OrElse StatCode = EnumClass.spStatictics.NoOfEmployees OrElse
-                    StatCode = EnumClass.spStatictics.TransferStatus OrElse StatCode = EnumClass.spStatictics.TypeOfContract OrElse
-                    StatCode = EnumClass.spStatictics.PurposeOfFinancing OrElse StatCode = EnumClass.spStatictics.TypeOfPaymentPeriod OrElse
-                    StatCode = EnumClass.spStatictics.CollateralType OrElse StatCode = EnumClass.spStatictics.NegativeStatusOfContract OrElse
-                    StatCode = EnumClass.spStatictics.PhaseOfContract OrElse StatCode = EnumClass.spStatictics.ContractStatus OrElse
-                    StatCode = EnumClass.spStatictics.CIBILRelation OrElse StatCode = EnumClass.spStatictics.CIBILCurrency OrElse
-                    StatCode = EnumClass.spStatictics.FundSupporter OrElse StatCode = EnumClass.spStatictics.UtilServiceType Then
+                ElseIf StatCode = iEnumClass.spStatictics.RejectReasonMaster Or StatCode = iEnumClass.spStatictics.Designation OrElse
+                    StatCode = iEnumClass.spStatictics.RoleOfCustomer OrElse
+                    StatCode = iEnumClass.spStatictics.Classification OrElse StatCode = iEnumClass.spStatictics.Gender OrElse
+                    StatCode = iEnumClass.spStatictics.MaritalStatus OrElse StatCode = iEnumClass.spStatictics.FateStatus OrElse
+                    StatCode = iEnumClass.spStatictics.SocialStatus OrElse StatCode = iEnumClass.spStatictics.Residency OrElse
+                    StatCode = iEnumClass.spStatictics.Employment OrElse StatCode = iEnumClass.spStatictics.EducationLevel OrElse
+                    StatCode = iEnumClass.spStatictics.PostalCodes OrElse StatCode = iEnumClass.spStatictics.LegalForm OrElse
+                    StatCode = iEnumClass.spStatictics.BusinessStatus OrElse StatCode = iEnumClass.spStatictics.IndustrySector OrElse
+                    StatCode = iEnumClass.spStatictics.NegativeStatus OrElse StatCode = iEnumClass.spStatictics.NoOfEmployees OrElse
+                    StatCode = iEnumClass.spStatictics.TransferStatus OrElse StatCode = iEnumClass.spStatictics.TypeOfContract OrElse
+                    StatCode = iEnumClass.spStatictics.PurposeOfFinancing OrElse StatCode = iEnumClass.spStatictics.TypeOfPaymentPeriod OrElse
+                    StatCode = iEnumClass.spStatictics.CollateralType OrElse StatCode = iEnumClass.spStatictics.NegativeStatusOfContract OrElse
+                    StatCode = iEnumClass.spStatictics.PhaseOfContract OrElse StatCode = iEnumClass.spStatictics.ContractStatus OrElse
+                    StatCode = iEnumClass.spStatictics.CIBILRelation OrElse StatCode = iEnumClass.spStatictics.CIBILCurrency OrElse
+                    StatCode = iEnumClass.spStatictics.FundSupporter OrElse StatCode = iEnumClass.spStatictics.UtilityServiceTypes Then
                     sQry = "SELECT  Code FROM " & TableName(StatCode) & " WHERE 1=1 "
                 Else
                     sQry = "SELECT Code FROM " & TableName(StatCode) & " WHERE UPPER(LangID)='EN-US' " & criteria
                 End If
 
-                If StatCode = EnumClass.spStatictics.AccountType Then
+                If StatCode = iEnumClass.spStatictics.AccountType Then
                     sQry = sQry & " AND Basetype<>1  " ' for not to show forex account type
                 End If
 
-                If StatCode = EnumClass.spStatictics.DirectChargesMaster Then
+                If StatCode = iEnumClass.spStatictics.DirectChargesMaster Then
                     sQry = sQry & " ORDER BY ChargesNo "
-                ElseIf StatCode = EnumClass.spStatictics.AccountRecoverMaster Then
+                ElseIf StatCode = iEnumClass.spStatictics.AccountRecoverMaster Then
                     sQry = sQry & " ORDER BY EmployeeCode "
                 Else
                     sQry = sQry & " ORDER BY Code "
@@ -179,25 +179,25 @@ savedata:
 
             ElseIf pListOption = EnumClass.myListOptions.LO_ForPrinting Then
 
-                If StatCode = EnumClass.spStatictics.StateMaster Or StatCode = EnumClass.spStatictics.DirectorMaster Then
+                If StatCode = iEnumClass.spStatictics.StateMaster Or StatCode = iEnumClass.spStatictics.DirectorMaster Then
                     If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                         strJoinPart = "a.code,NVL(b.Name,a.Name) AS descr "
                     Else
                         strJoinPart = "a.code,ISNULL(b.Name,a.Name) AS descr "
                     End If
-                ElseIf StatCode = EnumClass.spStatictics.DirectChargesMaster Then
+                ElseIf StatCode = iEnumClass.spStatictics.DirectChargesMaster Then
                     If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                         strJoinPart = "a.ChargesNo Code,NVL(a.Charges,'') AS Descr "
                     Else
                         strJoinPart = "a.ChargesNo Code,ISNULL(a.Charges,'') AS Descr "
                     End If
-                ElseIf StatCode = EnumClass.spStatictics.AccountRecoverMaster Then
+                ElseIf StatCode = iEnumClass.spStatictics.AccountRecoverMaster Then
                     If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                         strJoinPart = "a.EmployeeCode as Code,NVL(a.EmployeeName,'') AS descr "
                     Else
                         strJoinPart = "a.EmployeeCode as Code,ISNULL(a.EmployeeName,'') AS descr "
                     End If
-                ElseIf StatCode = EnumClass.spStatictics.TransferReason Then
+                ElseIf StatCode = iEnumClass.spStatictics.TransferReason Then
                     If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                         strJoinPart = "a.Code,NVL(a.descr,'') AS descr "
                     Else
@@ -211,7 +211,7 @@ savedata:
                     End If
                 End If
 
-                If StatCode = EnumClass.spStatictics.AccountType Then
+                If StatCode = iEnumClass.spStatictics.AccountType Then
                     If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                         strJoinPart = "a.code,NVL(b.accountname,a.accountname) AS accountname "
                     Else
@@ -219,7 +219,7 @@ savedata:
                     End If
                 End If
 
-                If StatCode = EnumClass.spStatictics.RejectionPMaster Then
+                If StatCode = iEnumClass.spStatictics.RejectionPMaster Then
                     If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                         strJoinPart = "a.code,NVL(b.description,a.description) AS description"
                     Else
@@ -227,7 +227,7 @@ savedata:
                     End If
                 End If
 
-                If StatCode = EnumClass.spStatictics.BranchMaster Then
+                If StatCode = iEnumClass.spStatictics.Branch Then
                     If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                         strJoinPart = "a.code,NVL(b.name,a.name) AS name "
                     Else
@@ -235,21 +235,21 @@ savedata:
                     End If
                 End If
 
-                If StatCode = EnumClass.spStatictics.OperationType Then
+                If StatCode = iEnumClass.spStatictics.OperationType Then
                     If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                         strJoinPart = "a.Code,NVL(b.descr,a.descr) AS descr ,NVL(a.Joint,0) As Jt,NVL(a.Minor,0) As Minr"
                     Else
                         strJoinPart = "a.Code,ISNULL(b.descr,a.descr) AS descr ,IsNull(a.Joint,0) As Jt,IsNull(a.Minor,0) As Minr"
                     End If
                 End If
-                If StatCode = EnumClass.spStatictics.FDRatePattern Then
+                If StatCode = iEnumClass.spStatictics.FDRatePattern Then
                     If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                         strJoinPart = "a.Code,NVL(b.descr,a.descr) AS descr ,a.Applicable,a.Monthly,a.Quarterly,a.HalfYearly,a.Yearly,a.Onmaturity,a.Staff,a.SeniorCitizen,a.intind "
                     Else
                         strJoinPart = "a.Code,ISNULL(b.descr,a.descr) AS descr ,a.Applicable,a.Monthly,a.Quarterly,a.HalfYearly,a.Yearly,a.Onmaturity,a.Staff,a.SeniorCitizen,a.intind "
                     End If
                 End If
-                If StatCode = EnumClass.spStatictics.CountryMaster Then
+                If StatCode = iEnumClass.spStatictics.Country Then
                     If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                         strJoinPart = "a.Code,NVL(b.descr,a.descr) AS descr,a.CurrencyCode,a.LangId,NVL(b.Nationality,a.Nationality) AS Nationality,a.NameLocal"
                     Else
@@ -258,7 +258,7 @@ savedata:
 
                 End If
 
-                If StatCode = EnumClass.spStatictics.StateMaster Then
+                If StatCode = iEnumClass.spStatictics.StateMaster Then
                     sQry = "SELECT " & strJoinPart & " FROM " & TableName(StatCode) &
                             " a LEFT OUTER JOIN " & TableName(StatCode) & " b ON a.Code=b.Code "
                     If criteria <> "" Then
@@ -266,30 +266,30 @@ savedata:
                     Else
                         sQry = sQry
                     End If
-                ElseIf StatCode = EnumClass.spStatictics.DirectChargesMaster Then
+                ElseIf StatCode = iEnumClass.spStatictics.DirectChargesMaster Then
                     sQry = "Select " & strJoinPart & " FROM " & TableName(StatCode) & " a "
-                ElseIf StatCode = EnumClass.spStatictics.AccountRecoverMaster Then
+                ElseIf StatCode = iEnumClass.spStatictics.AccountRecoverMaster Then
                     sQry = "Select a.code,a.descr FROM " & TableName(StatCode) & " a "
 
-                ElseIf StatCode = EnumClass.spStatictics.Designation OrElse StatCode = EnumClass.spStatictics.RoleOfCustomer OrElse
-                    StatCode = EnumClass.spStatictics.ClassificationMst OrElse StatCode = EnumClass.spStatictics.Gender OrElse
-                    StatCode = EnumClass.spStatictics.MaritalStatus OrElse StatCode = EnumClass.spStatictics.FateStatus OrElse
-                    StatCode = EnumClass.spStatictics.SocialStatus OrElse StatCode = EnumClass.spStatictics.Residency OrElse
-                    StatCode = EnumClass.spStatictics.Employment OrElse StatCode = EnumClass.spStatictics.EducationLevel OrElse
-                    StatCode = EnumClass.spStatictics.PostalCodes OrElse StatCode = EnumClass.spStatictics.LegalForm OrElse
-                    StatCode = EnumClass.spStatictics.BusinessStatus OrElse StatCode = EnumClass.spStatictics.IndustrySector OrElse
-                    StatCode = EnumClass.spStatictics.NegativeStatus OrElse StatCode = EnumClass.spStatictics.NoOfEmployees OrElse
-                    StatCode = EnumClass.spStatictics.TransferStatus OrElse StatCode = EnumClass.spStatictics.TypeOfContract OrElse
-                    StatCode = EnumClass.spStatictics.PurposeOfFinancing OrElse StatCode = EnumClass.spStatictics.TypeOfPaymentPeriod OrElse
-                    StatCode = EnumClass.spStatictics.CollateralType OrElse StatCode = EnumClass.spStatictics.NegativeStatusOfContract OrElse
-                    StatCode = EnumClass.spStatictics.PhaseOfContract OrElse StatCode = EnumClass.spStatictics.ContractStatus OrElse
-                    StatCode = EnumClass.spStatictics.CIBILRelation OrElse StatCode = EnumClass.spStatictics.CIBILCurrency Then
+                ElseIf StatCode = iEnumClass.spStatictics.Designation OrElse StatCode = iEnumClass.spStatictics.RoleOfCustomer OrElse
+                    StatCode = iEnumClass.spStatictics.Classification OrElse StatCode = iEnumClass.spStatictics.Gender OrElse
+                    StatCode = iEnumClass.spStatictics.MaritalStatus OrElse StatCode = iEnumClass.spStatictics.FateStatus OrElse
+                    StatCode = iEnumClass.spStatictics.SocialStatus OrElse StatCode = iEnumClass.spStatictics.Residency OrElse
+                    StatCode = iEnumClass.spStatictics.Employment OrElse StatCode = iEnumClass.spStatictics.EducationLevel OrElse
+                    StatCode = iEnumClass.spStatictics.PostalCodes OrElse StatCode = iEnumClass.spStatictics.LegalForm OrElse
+                    StatCode = iEnumClass.spStatictics.BusinessStatus OrElse StatCode = iEnumClass.spStatictics.IndustrySector OrElse
+                    StatCode = iEnumClass.spStatictics.NegativeStatus OrElse StatCode = iEnumClass.spStatictics.NoOfEmployees OrElse
+                    StatCode = iEnumClass.spStatictics.TransferStatus OrElse StatCode = iEnumClass.spStatictics.TypeOfContract OrElse
+                    StatCode = iEnumClass.spStatictics.PurposeOfFinancing OrElse StatCode = iEnumClass.spStatictics.TypeOfPaymentPeriod OrElse
+                    StatCode = iEnumClass.spStatictics.CollateralType OrElse StatCode = iEnumClass.spStatictics.NegativeStatusOfContract OrElse
+                    StatCode = iEnumClass.spStatictics.PhaseOfContract OrElse StatCode = iEnumClass.spStatictics.ContractStatus OrElse
+                    StatCode = iEnumClass.spStatictics.CIBILRelation OrElse StatCode = iEnumClass.spStatictics.CIBILCurrency Then
                     sQry = "Select a.code,a.descr FROM " & TableName(StatCode) & " a "
 
-                ElseIf StatCode = EnumClass.spStatictics.RejectReasonMaster OrElse StatCode = EnumClass.spStatictics.FundSupporter Then
+                ElseIf StatCode = iEnumClass.spStatictics.RejectReasonMaster OrElse StatCode = iEnumClass.spStatictics.FundSupporter Then
                     sQry = "Select " & strJoinPart & " FROM " & TableName(StatCode) &
                            " a "
-                ElseIf StatCode = EnumClass.spStatictics.TransferReason Then
+                ElseIf StatCode = iEnumClass.spStatictics.TransferReason Then
                     sQry = "Select " & strJoinPart & " FROM " & TableName(StatCode) &
                            " a "
                 Else
@@ -298,13 +298,13 @@ savedata:
                     sQry = sQry & " WHERE UPPER(a.LangID)='EN-US' " & criteria
                 End If
 
-                If StatCode = EnumClass.spStatictics.AccountType Then
+                If StatCode = iEnumClass.spStatictics.AccountType Then
                     sQry = sQry & " AND a.Basetype<>1  " ' for not to show forex account type
                 End If
 
-                If StatCode = EnumClass.spStatictics.DirectChargesMaster Then
+                If StatCode = iEnumClass.spStatictics.DirectChargesMaster Then
                     sQry = sQry & " ORDER BY a.ChargesNo "
-                ElseIf StatCode = EnumClass.spStatictics.AccountRecoverMaster Then
+                ElseIf StatCode = iEnumClass.spStatictics.AccountRecoverMaster Then
                     sQry = sQry & " ORDER BY a.EmployeeCode "
                 Else
                     sQry = sQry & " ORDER BY a.Code "
@@ -314,36 +314,36 @@ savedata:
 
             ElseIf pListOption = EnumClass.myListOptions.LO_ForCombo Then
 
-                If StatCode = EnumClass.spStatictics.AccountType Then
+                If StatCode = iEnumClass.spStatictics.AccountType Then
                     strOrderBy = " AND Basetype<>1  " ' for not to show forex account type
                 End If
-                If StatCode = EnumClass.spStatictics.StateMaster OrElse StatCode = EnumClass.spStatictics.PatternMaster OrElse
-                    StatCode = EnumClass.spStatictics.IBCConditions Then
+                If StatCode = iEnumClass.spStatictics.StateMaster OrElse StatCode = iEnumClass.spStatictics.PatternMaster OrElse
+                    StatCode = iEnumClass.spStatictics.IBCConditions Then
                     sQry = dbHelper.GetSelectQuery(TableName(StatCode)) & " WHERE  1 =1 " & criteria
                 Else
-                    If StatCode = EnumClass.spStatictics.DirectChargesMaster Then
+                    If StatCode = iEnumClass.spStatictics.DirectChargesMaster Then
                         sQry = "Select Auto,ChargesNo Code,Charges Descr,PLACNo,Opr,EntryTime,Status from " & TableName(StatCode)
                         GetList = OpenDataTable(sQry, "", True)
                         Exit Function
                     End If
-                    If StatCode = EnumClass.spStatictics.AccountRecoverMaster OrElse StatCode = EnumClass.spStatictics.RejectReasonMaster OrElse
-                        StatCode = EnumClass.spStatictics.IBBillPayCompany OrElse StatCode = EnumClass.spStatictics.IBFeesPayInstitution OrElse
-                        StatCode = EnumClass.spStatictics.IBInsuranceCompany OrElse StatCode = EnumClass.spStatictics.IBPilgrim OrElse
-                        StatCode = EnumClass.spStatictics.LoanGuarantee OrElse
-                        StatCode = EnumClass.spStatictics.Designation OrElse StatCode = EnumClass.spStatictics.RoleOfCustomer OrElse
-                        StatCode = EnumClass.spStatictics.ClassificationMst OrElse StatCode = EnumClass.spStatictics.Gender OrElse
-                        StatCode = EnumClass.spStatictics.MaritalStatus OrElse StatCode = EnumClass.spStatictics.FateStatus OrElse
-                        StatCode = EnumClass.spStatictics.SocialStatus OrElse StatCode = EnumClass.spStatictics.Residency OrElse
-                        StatCode = EnumClass.spStatictics.Employment OrElse StatCode = EnumClass.spStatictics.EducationLevel OrElse
-                        StatCode = EnumClass.spStatictics.PostalCodes OrElse StatCode = EnumClass.spStatictics.LegalForm OrElse
-                        StatCode = EnumClass.spStatictics.BusinessStatus OrElse StatCode = EnumClass.spStatictics.IndustrySector OrElse
-                        StatCode = EnumClass.spStatictics.NegativeStatus OrElse StatCode = EnumClass.spStatictics.NoOfEmployees OrElse
-                        StatCode = EnumClass.spStatictics.TransferStatus OrElse StatCode = EnumClass.spStatictics.TypeOfContract OrElse
-                        StatCode = EnumClass.spStatictics.PurposeOfFinancing OrElse StatCode = EnumClass.spStatictics.TypeOfPaymentPeriod OrElse
-                        StatCode = EnumClass.spStatictics.CollateralType OrElse StatCode = EnumClass.spStatictics.NegativeStatusOfContract OrElse
-                        StatCode = EnumClass.spStatictics.PhaseOfContract OrElse StatCode = EnumClass.spStatictics.ContractStatus OrElse
-                        StatCode = EnumClass.spStatictics.CIBILRelation OrElse StatCode = EnumClass.spStatictics.CIBILCurrency OrElse
-                        StatCode = EnumClass.spStatictics.FundSupporter OrElse StatCode = EnumClass.spStatictics.UtilServiceType Then
+                    If StatCode = iEnumClass.spStatictics.AccountRecoverMaster OrElse StatCode = iEnumClass.spStatictics.RejectReasonMaster OrElse
+                        StatCode = iEnumClass.spStatictics.IBBillPayCompany OrElse StatCode = iEnumClass.spStatictics.IBFeesPayInstitution OrElse
+                        StatCode = iEnumClass.spStatictics.IBInsuranceCompany OrElse StatCode = iEnumClass.spStatictics.IBPilgrim OrElse
+                        StatCode = iEnumClass.spStatictics.LoanGuarantee OrElse
+                        StatCode = iEnumClass.spStatictics.Designation OrElse StatCode = iEnumClass.spStatictics.RoleOfCustomer OrElse
+                        StatCode = iEnumClass.spStatictics.Classification OrElse StatCode = iEnumClass.spStatictics.Gender OrElse
+                        StatCode = iEnumClass.spStatictics.MaritalStatus OrElse StatCode = iEnumClass.spStatictics.FateStatus OrElse
+                        StatCode = iEnumClass.spStatictics.SocialStatus OrElse StatCode = iEnumClass.spStatictics.Residency OrElse
+                        StatCode = iEnumClass.spStatictics.Employment OrElse StatCode = iEnumClass.spStatictics.EducationLevel OrElse
+                        StatCode = iEnumClass.spStatictics.PostalCodes OrElse StatCode = iEnumClass.spStatictics.LegalForm OrElse
+                        StatCode = iEnumClass.spStatictics.BusinessStatus OrElse StatCode = iEnumClass.spStatictics.IndustrySector OrElse
+                        StatCode = iEnumClass.spStatictics.NegativeStatus OrElse StatCode = iEnumClass.spStatictics.NoOfEmployees OrElse
+                        StatCode = iEnumClass.spStatictics.TransferStatus OrElse StatCode = iEnumClass.spStatictics.TypeOfContract OrElse
+                        StatCode = iEnumClass.spStatictics.PurposeOfFinancing OrElse StatCode = iEnumClass.spStatictics.TypeOfPaymentPeriod OrElse
+                        StatCode = iEnumClass.spStatictics.CollateralType OrElse StatCode = iEnumClass.spStatictics.NegativeStatusOfContract OrElse
+                        StatCode = iEnumClass.spStatictics.PhaseOfContract OrElse StatCode = iEnumClass.spStatictics.ContractStatus OrElse
+                        StatCode = iEnumClass.spStatictics.CIBILRelation OrElse StatCode = iEnumClass.spStatictics.CIBILCurrency OrElse
+                        StatCode = iEnumClass.spStatictics.FundSupporter OrElse StatCode = iEnumClass.spStatictics.UtilityServiceTypes Then
                         sQry = dbHelper.GetSelectQuery(TableName(StatCode)) & " WHERE  1 = 1 "
                     Else
                         sQry = dbHelper.GetSelectQuery(TableName(StatCode)) & " WHERE UPPER(LangID)='" & langid.ToUpper & "' " & criteria
@@ -352,34 +352,34 @@ savedata:
                 sQry = sQry & strOrderBy
                 sQry = sQry & " UNION "
 
-                If StatCode = EnumClass.spStatictics.StateMaster Or StatCode = EnumClass.spStatictics.RejectReasonMaster OrElse
-                    StatCode = EnumClass.spStatictics.IBBillPayCompany OrElse StatCode = EnumClass.spStatictics.IBFeesPayInstitution OrElse
-                    StatCode = EnumClass.spStatictics.IBInsuranceCompany OrElse StatCode = EnumClass.spStatictics.IBPilgrim OrElse
-                    StatCode = EnumClass.spStatictics.LoanGuarantee OrElse StatCode = EnumClass.spStatictics.PatternMaster OrElse
-                    StatCode = EnumClass.spStatictics.IBCConditions OrElse
-                    StatCode = EnumClass.spStatictics.Designation OrElse StatCode = EnumClass.spStatictics.RoleOfCustomer OrElse
-                    StatCode = EnumClass.spStatictics.ClassificationMst OrElse StatCode = EnumClass.spStatictics.Gender OrElse
-                    StatCode = EnumClass.spStatictics.MaritalStatus OrElse StatCode = EnumClass.spStatictics.FateStatus OrElse
-                    StatCode = EnumClass.spStatictics.SocialStatus OrElse StatCode = EnumClass.spStatictics.Residency OrElse
-                    StatCode = EnumClass.spStatictics.Employment OrElse StatCode = EnumClass.spStatictics.EducationLevel OrElse
-                    StatCode = EnumClass.spStatictics.PostalCodes OrElse StatCode = EnumClass.spStatictics.LegalForm OrElse
-                    StatCode = EnumClass.spStatictics.BusinessStatus OrElse StatCode = EnumClass.spStatictics.IndustrySector OrElse
-                    StatCode = EnumClass.spStatictics.NegativeStatus OrElse StatCode = EnumClass.spStatictics.NoOfEmployees OrElse
-                    StatCode = EnumClass.spStatictics.TransferStatus OrElse StatCode = EnumClass.spStatictics.TypeOfContract OrElse
-                    StatCode = EnumClass.spStatictics.PurposeOfFinancing OrElse StatCode = EnumClass.spStatictics.TypeOfPaymentPeriod OrElse
-                    StatCode = EnumClass.spStatictics.CollateralType OrElse StatCode = EnumClass.spStatictics.NegativeStatusOfContract OrElse
-                    StatCode = EnumClass.spStatictics.PhaseOfContract OrElse StatCode = EnumClass.spStatictics.ContractStatus OrElse
-                    StatCode = EnumClass.spStatictics.CIBILRelation OrElse StatCode = EnumClass.spStatictics.CIBILCurrency OrElse
-                    StatCode = EnumClass.spStatictics.FundSupporter OrElse StatCode = EnumClass.spStatictics.UtilServiceType Then
+                If StatCode = iEnumClass.spStatictics.StateMaster Or StatCode = iEnumClass.spStatictics.RejectReasonMaster OrElse
+                    StatCode = iEnumClass.spStatictics.IBBillPayCompany OrElse StatCode = iEnumClass.spStatictics.IBFeesPayInstitution OrElse
+                    StatCode = iEnumClass.spStatictics.IBInsuranceCompany OrElse StatCode = iEnumClass.spStatictics.IBPilgrim OrElse
+                    StatCode = iEnumClass.spStatictics.LoanGuarantee OrElse StatCode = iEnumClass.spStatictics.PatternMaster OrElse
+                    StatCode = iEnumClass.spStatictics.IBCConditions OrElse
+                    StatCode = iEnumClass.spStatictics.Designation OrElse StatCode = iEnumClass.spStatictics.RoleOfCustomer OrElse
+                    StatCode = iEnumClass.spStatictics.Classification OrElse StatCode = iEnumClass.spStatictics.Gender OrElse
+                    StatCode = iEnumClass.spStatictics.MaritalStatus OrElse StatCode = iEnumClass.spStatictics.FateStatus OrElse
+                    StatCode = iEnumClass.spStatictics.SocialStatus OrElse StatCode = iEnumClass.spStatictics.Residency OrElse
+                    StatCode = iEnumClass.spStatictics.Employment OrElse StatCode = iEnumClass.spStatictics.EducationLevel OrElse
+                    StatCode = iEnumClass.spStatictics.PostalCodes OrElse StatCode = iEnumClass.spStatictics.LegalForm OrElse
+                    StatCode = iEnumClass.spStatictics.BusinessStatus OrElse StatCode = iEnumClass.spStatictics.IndustrySector OrElse
+                    StatCode = iEnumClass.spStatictics.NegativeStatus OrElse StatCode = iEnumClass.spStatictics.NoOfEmployees OrElse
+                    StatCode = iEnumClass.spStatictics.TransferStatus OrElse StatCode = iEnumClass.spStatictics.TypeOfContract OrElse
+                    StatCode = iEnumClass.spStatictics.PurposeOfFinancing OrElse StatCode = iEnumClass.spStatictics.TypeOfPaymentPeriod OrElse
+                    StatCode = iEnumClass.spStatictics.CollateralType OrElse StatCode = iEnumClass.spStatictics.NegativeStatusOfContract OrElse
+                    StatCode = iEnumClass.spStatictics.PhaseOfContract OrElse StatCode = iEnumClass.spStatictics.ContractStatus OrElse
+                    StatCode = iEnumClass.spStatictics.CIBILRelation OrElse StatCode = iEnumClass.spStatictics.CIBILCurrency OrElse
+                    StatCode = iEnumClass.spStatictics.FundSupporter OrElse StatCode = iEnumClass.spStatictics.UtilityServiceTypes Then
                     sQry = sQry & dbHelper.GetSelectQuery(TableName(StatCode)) & " WHERE  Code NOT IN(SELECT Code FROM " & TableName(StatCode) & " ) " & criteria
-                ElseIf StatCode = EnumClass.spStatictics.AccountRecoverMaster Then
+                ElseIf StatCode = iEnumClass.spStatictics.AccountRecoverMaster Then
                     sQry = sQry & dbHelper.GetSelectQuery(TableName(StatCode)) & " WHERE  EmployeeCode NOT IN(SELECT EmployeeCode FROM " & TableName(StatCode) & " ) "
                 Else
                     sQry = sQry & dbHelper.GetSelectQuery(TableName(StatCode)) & " WHERE UPPER(LangID)='EN-US' AND Code NOT IN(SELECT Code FROM " & TableName(StatCode) & " WHERE UPPER(LangID)='" & langid.ToUpper & "') " & criteria
                 End If
                 sQry = sQry & strOrderBy
 
-                If StatCode = EnumClass.spStatictics.AccountRecoverMaster Then
+                If StatCode = iEnumClass.spStatictics.AccountRecoverMaster Then
                     If DBType = EnumClass.DataBaseTypeEnum.SQLServer Then
                         sQry = sQry & " ORDER BY EmployeeCode "
                     ElseIf DBType = EnumClass.DataBaseTypeEnum.Oracle Then
@@ -399,288 +399,288 @@ savedata:
             Throw basGen.VSTLError(ex, "GetList", gModuleName, True)
         End Try
     End Function
-    Default Public ReadOnly Property TableName(ByVal StatCode As EnumClass.spStatictics) As String
+    Default Public ReadOnly Property TableName(ByVal StatCode As iEnumClass.spStatictics) As String
         Get
             Select Case StatCode
-                Case EnumClass.spStatictics.BranchMaster
+                Case iEnumClass.spStatictics.Branch
                     Return "BranchMaster"
-                Case EnumClass.spStatictics.AccountType
+                Case iEnumClass.spStatictics.AccountType
                     Return "AccountType"
-                Case EnumClass.spStatictics.AccountStatus
+                Case iEnumClass.spStatictics.AccountStatus
                     Return "AccountStatus"
-                Case EnumClass.spStatictics.Authority
+                Case iEnumClass.spStatictics.Authority
                     Return "Authority"
-                Case EnumClass.spStatictics.Category
+                Case iEnumClass.spStatictics.Category
                     Return "Category"
-                Case EnumClass.spStatictics.Classification
+                Case iEnumClass.spStatictics.Classification
                     Return "Classification"
-                Case EnumClass.spStatictics.Constitution
+                Case iEnumClass.spStatictics.Constitution
                     Return "Constitution"
-                Case EnumClass.spStatictics.CountryMaster
+                Case iEnumClass.spStatictics.Country
                     Return "Country"
-                Case EnumClass.spStatictics.AgentCode
+                Case iEnumClass.spStatictics.AgentCode
                     Return "AgentCode"
-                Case EnumClass.spStatictics.FreezingInd
+                Case iEnumClass.spStatictics.FreezingIndicator
                     Return "FreezingInd"
-                Case EnumClass.spStatictics.GovtGuarantee
+                Case iEnumClass.spStatictics.GovernmentGuarantee
                     Return "GovtGuarantee"
-                Case EnumClass.spStatictics.Health
+                Case iEnumClass.spStatictics.Health
                     Return "Health"
-                Case EnumClass.spStatictics.IncomeTax
+                Case iEnumClass.spStatictics.IncomeTax
                     Return "IncomeTax"
-                Case EnumClass.spStatictics.Industry
+                Case iEnumClass.spStatictics.Industry
                     Return "Industry"
-                Case EnumClass.spStatictics.Location
+                Case iEnumClass.spStatictics.Location
                     Return "Location"
-                Case EnumClass.spStatictics.MRTP
+                Case iEnumClass.spStatictics.MRTP
                     Return "MRTP"
-                Case EnumClass.spStatictics.Occupation
+                Case iEnumClass.spStatictics.Occupation
                     Return "Occupation"
-                Case EnumClass.spStatictics.PassingIndicator
+                Case iEnumClass.spStatictics.PassingIndicator
                     Return "PassingIndicator"
-                Case EnumClass.spStatictics.Sector
+                Case iEnumClass.spStatictics.Sector
                     Return "Sector"
-                Case EnumClass.spStatictics.Purpose
+                Case iEnumClass.spStatictics.Purpose
                     Return "Purpose"
-                Case EnumClass.spStatictics.ReFinance
+                Case iEnumClass.spStatictics.Refinance
                     Return "ReFinance"
-                Case EnumClass.spStatictics.SCC
+                Case iEnumClass.spStatictics.SCC
                     Return "SCC"
-                Case EnumClass.spStatictics.SccClassification
+                Case iEnumClass.spStatictics.SccClassification
                     Return "SccClassification"
-                Case EnumClass.spStatictics.Segment
+                Case iEnumClass.spStatictics.Segment
                     Return "Segment"
-                Case EnumClass.spStatictics.SSI
+                Case iEnumClass.spStatictics.SSI
                     Return "SSI"
-                Case EnumClass.spStatictics.TwentyPoint
+                Case iEnumClass.spStatictics.TwentyPoint
                     Return "TwentyPoint"
-                Case EnumClass.spStatictics.OperationType
+                Case iEnumClass.spStatictics.OperationType
                     Return "OperationMode"
-                Case EnumClass.spStatictics.Dishonour
+                Case iEnumClass.spStatictics.DisHonour
                     Return "Dishonour"
-                Case EnumClass.spStatictics.FDRatePattern
+                Case iEnumClass.spStatictics.FDRatePattern
                     Return "FDRatePattern"
-                Case EnumClass.spStatictics.DepositSource
+                Case iEnumClass.spStatictics.DepositSource
                     Return "DepositSource"
-                Case EnumClass.spStatictics.NPA
+                Case iEnumClass.spStatictics.NPACode
                     Return "NPA"
-                Case EnumClass.spStatictics.RemarkTypes
+                Case iEnumClass.spStatictics.RemarkTypes
                     Return "RemarkTypes"
-                Case EnumClass.spStatictics.LimitNature
+                Case iEnumClass.spStatictics.LimitNature
                     Return "LimitNature"
-                Case EnumClass.spStatictics.SecurityNature
+                Case iEnumClass.spStatictics.SecurityNature
                     Return "SecurityNature"
-                Case EnumClass.spStatictics.CreditInterestIndicator
+                Case iEnumClass.spStatictics.CrIntIndicator
                     Return "CreditInterestIndicator"
-                Case EnumClass.spStatictics.DebitInterestIndicator
+                Case iEnumClass.spStatictics.DrIntIndicator
                     Return "DebitInterestIndicator"
-                Case EnumClass.spStatictics.PenalInterestIndicator
+                Case iEnumClass.spStatictics.PenalIntIndicator
                     Return "PenalInterestIndicator"
-                Case EnumClass.spStatictics.NRICode
+                Case iEnumClass.spStatictics.NRICode
                     Return "NRICode"
-                Case EnumClass.spStatictics.Relation
+                Case iEnumClass.spStatictics.Relation
                     Return "Relation"
-                Case EnumClass.spStatictics.RiskFactor
+                Case iEnumClass.spStatictics.RiskFactor
                     Return "RiskFactor"
-                Case EnumClass.spStatictics.InsuranceCompanyMaster
+                Case iEnumClass.spStatictics.InsuranceCompanyMst
                     Return "InsuranceCompanyMaster"
-                Case EnumClass.spStatictics.DocumentTypeMaster
+                Case iEnumClass.spStatictics.DocumentTypeMst
                     Return "DocumentTypeMaster"
-                Case EnumClass.spStatictics.ActivityCode
+                Case iEnumClass.spStatictics.ActivityCode
                     Return "ActivityCode"
-                Case EnumClass.spStatictics.GradeMaster
+                Case iEnumClass.spStatictics.GradeMst
                     Return "GradeMaster"
-                Case EnumClass.spStatictics.AdequacyCapitalMaster
+                Case iEnumClass.spStatictics.AdequacyCapitalMst
                     Return "AdequacyCapitalMaster"
-                Case EnumClass.spStatictics.InspectionStatus
+                Case iEnumClass.spStatictics.InspectionStatus
                     Return "InspectionStatus"
-                Case EnumClass.spStatictics.UtilServiceType
+                Case iEnumClass.spStatictics.UtilityServiceTypes
                     Return "UtilServiceType"
-                Case EnumClass.spStatictics.CounterGuarantee
+                Case iEnumClass.spStatictics.CounterGuarantee
                     Return "CounterGuarantee"
-                Case EnumClass.spStatictics.RejectionPMaster
+                Case iEnumClass.spStatictics.RejectionPMaster
                     Return "RejectCode"
-                Case EnumClass.spStatictics.Area
+                Case iEnumClass.spStatictics.Area
                     Return "Area"
-                Case EnumClass.spStatictics.Scheme
+                Case iEnumClass.spStatictics.Scheme
                     Return "Scheme"
-                Case EnumClass.spStatictics.FDRatePatternMaster
+                Case iEnumClass.spStatictics.FDRatePattern
                     Return "FDRatePattern"
-                Case EnumClass.spStatictics.CardType
+                Case iEnumClass.spStatictics.CardTypeMaster
                     Return "CardType"
-                Case EnumClass.spStatictics.StockExchange
+                Case iEnumClass.spStatictics.StockExchange
                     Return "StockExchange"
-                Case EnumClass.spStatictics.Religion
+                Case iEnumClass.spStatictics.Religion
                     Return "Religion"
-                Case EnumClass.spStatictics.Caste
+                Case iEnumClass.spStatictics.Caste
                     Return "Caste"
-                Case EnumClass.spStatictics.Education
+                Case iEnumClass.spStatictics.Education
                     Return "education"
-                Case EnumClass.spStatictics.House
+                Case iEnumClass.spStatictics.House
                     Return "house"
-                Case EnumClass.spStatictics.SalariedGrade
+                Case iEnumClass.spStatictics.SalariedGrade
                     Return "salariedgrade"
-                Case EnumClass.spStatictics.Vehicle
+                Case iEnumClass.spStatictics.Vehicle
                     Return "vehicle"
-                Case EnumClass.spStatictics.SuspiciousTypes
+                Case iEnumClass.spStatictics.SuspiciousTypes
                     Return "SuspiciousTypes"
-                Case EnumClass.spStatictics.ClassificationCode
+                Case iEnumClass.spStatictics.Classification
                     Return "LevelDesc"
-                Case EnumClass.spStatictics.ExternalLocation
+                Case iEnumClass.spStatictics.ExternalLocation
                     Return "ExternalLocation"
-                Case EnumClass.spStatictics.LoanNature
+                Case iEnumClass.spStatictics.LoanNature
                     Return "LoanNature"
-                Case EnumClass.spStatictics.LoanSector
+                Case iEnumClass.spStatictics.LoanSector
                     Return "LoanSector"
-                Case EnumClass.spStatictics.LoanTerm
+                Case iEnumClass.spStatictics.LoanTerm
                     Return "LoanTerm"
-                Case EnumClass.spStatictics.LoanScheme
+                Case iEnumClass.spStatictics.LoanScheme
                     Return "LoanScheme"
-                Case EnumClass.spStatictics.LoanCategory
+                Case iEnumClass.spStatictics.LoanCategory
                     Return "LoanCategory"
-                Case EnumClass.spStatictics.LoanClassification
+                Case iEnumClass.spStatictics.LoanClassification
                     Return "LoanClassification"
-                Case EnumClass.spStatictics.CustStatus
+                Case iEnumClass.spStatictics.CustStatus
                     Return "CustStatus"
-                Case EnumClass.spStatictics.LegalStatus
+                Case iEnumClass.spStatictics.LegalStatus
                     Return "legalStatus"
-                Case EnumClass.spStatictics.Division
+                Case iEnumClass.spStatictics.Division
                     Return "Division"
-                Case EnumClass.spStatictics.Period
+                Case iEnumClass.spStatictics.Period
                     Return "Period"
-                Case EnumClass.spStatictics.SubSector
+                Case iEnumClass.spStatictics.SubSector
                     Return "SubSector"
-                Case EnumClass.spStatictics.SubPurpose
+                Case iEnumClass.spStatictics.SubPurpose
                     Return "SubPurpose"
-                Case EnumClass.spStatictics.TrnPurpose
+                Case iEnumClass.spStatictics.TrnPurpose
                     Return "TrnPurpose"
-                Case EnumClass.spStatictics.InvestorType
+                Case iEnumClass.spStatictics.InvestorType
                     Return "InvestorType"
-                Case EnumClass.spStatictics.ScriptTransaction
+                Case iEnumClass.spStatictics.ScriptTransaction
                     Return "ScriptTransaction"
-                Case EnumClass.spStatictics.ShareSecurityNature
+                Case iEnumClass.spStatictics.ShareSecurityNature
                     Return "ShareSecurityNature"
-                Case EnumClass.spStatictics.ClientType
+                Case iEnumClass.spStatictics.ClientType
                     Return "ClientType"
-                Case EnumClass.spStatictics.ClientSubType
+                Case iEnumClass.spStatictics.ClientSubType
                     Return "ClientSubType"
-                Case EnumClass.spStatictics.CategoryType
+                Case iEnumClass.spStatictics.CategoryType
                     Return "CategoryType"
-                Case EnumClass.spStatictics.CourierType
+                Case iEnumClass.spStatictics.CourierType
                     Return "CourierType"
-                Case EnumClass.spStatictics.GoldItemType
+                Case iEnumClass.spStatictics.GoldItemType
                     Return "GoldItemType"
-                Case EnumClass.spStatictics.BullionType
+                Case iEnumClass.spStatictics.BullionType
                     Return "BullionTypeMst"
-                Case EnumClass.spStatictics.Supplier
+                Case iEnumClass.spStatictics.Supplier
                     Return "Supplier"
-                Case EnumClass.spStatictics.RegistrationType
+                Case iEnumClass.spStatictics.RegistrationType
                     Return "RegistrationType"
-                Case EnumClass.spStatictics.ReturnReason
+                Case iEnumClass.spStatictics.ReturnReason
                     Return "returnreason"
-                Case EnumClass.spStatictics.StateMaster
+                Case iEnumClass.spStatictics.StateMaster
                     Return "InsuranceType"
-                Case EnumClass.spStatictics.DirectorMaster
+                Case iEnumClass.spStatictics.DirectorMaster
                     Return "DirectorMaster"
-                Case EnumClass.spStatictics.DirectChargesMaster
+                Case iEnumClass.spStatictics.DirectChargesMaster
                     Return "DirectChargesMst"
-                Case EnumClass.spStatictics.AccountRecoverMaster
+                Case iEnumClass.spStatictics.AccountRecoverMaster
                     Return "AccountRecoveryMst"
-                Case EnumClass.spStatictics.RejectReasonMaster
+                Case iEnumClass.spStatictics.RejectReasonMaster
                     Return "RejectReasonMaster"
-                Case EnumClass.spStatictics.SourceOfFund
+                Case iEnumClass.spStatictics.SourceOfFund
                     Return "sourceoffund"
-                Case EnumClass.spStatictics.AcPurpose
+                Case iEnumClass.spStatictics.AcPurpose
                     Return "AcPurpose"
-                Case EnumClass.spStatictics.TransferReason
+                Case iEnumClass.spStatictics.TransferReason
                     Return "EmployedIn"
-                Case EnumClass.spStatictics.ReferedBy
+                Case iEnumClass.spStatictics.ReferedBy
                     Return "Referedby"
-                Case EnumClass.spStatictics.IBBillPayCompany
+                Case iEnumClass.spStatictics.IBBillPayCompany
                     Return "IBBillPayCompanyMaster"
-                Case EnumClass.spStatictics.IBFeesPayInstitution
+                Case iEnumClass.spStatictics.IBFeesPayInstitution
                     Return "IBFeesPayInstituteMaster"
-                Case EnumClass.spStatictics.IBPilgrim
+                Case iEnumClass.spStatictics.IBPilgrim
                     Return "IBPilgrimMaster"
-                Case EnumClass.spStatictics.IBInsuranceCompany
+                Case iEnumClass.spStatictics.IBInsuranceCompany
                     Return "IBInsuranceCompanyMaster"
-                Case EnumClass.spStatictics.AccountClosingReason
+                Case iEnumClass.spStatictics.AccountClosingReason
                     Return "Acclosereason"
-                Case EnumClass.spStatictics.LoanGuarantee
+                Case iEnumClass.spStatictics.LoanGuarantee
                     Return "LoanGuaranteeMast"
-                Case EnumClass.spStatictics.ProfitSharing
+                Case iEnumClass.spStatictics.ProfitSharing
                     Return "ProfitSharingMst"
-                Case EnumClass.spStatictics.KPIFactor
+                Case iEnumClass.spStatictics.KPIFactor
                     Return "KPIFactorMst"
-                Case EnumClass.spStatictics.LifeStyle
+                Case iEnumClass.spStatictics.LifeStyle
                     Return "LifeStyle"
-                Case EnumClass.spStatictics.RatioAnalysis
+                Case iEnumClass.spStatictics.RatioAnalysis
                     Return "RatioAnalysis"
-                Case EnumClass.spStatictics.PatternMaster
+                Case iEnumClass.spStatictics.PatternMaster
                     Return "PatternMaster"
-                Case EnumClass.spStatictics.QuestionMastGroup
+                Case iEnumClass.spStatictics.QuestionMastGroup
                     Return "QuestionMastGroup"
-                Case EnumClass.spStatictics.IBCConditions
+                Case iEnumClass.spStatictics.IBCConditions
                     Return "IBCConditions"
-                Case EnumClass.spStatictics.DirRelation
+                Case iEnumClass.spStatictics.DirRelation
                     Return "DirRelation"
-                Case EnumClass.spStatictics.MFMaster
+                Case iEnumClass.spStatictics.MFMaster
                     Return "MFMaster"
-                Case EnumClass.spStatictics.DPServiceProvider
+                Case iEnumClass.spStatictics.DPServiceProvider
                     Return "DPServiceProvider"
-                Case EnumClass.spStatictics.Designation
+                Case iEnumClass.spStatictics.Designation
                     Return "Designation"
-                Case EnumClass.spStatictics.RoleOfCustomer
+                Case iEnumClass.spStatictics.RoleOfCustomer
                     Return "RoleOfCustomerMst"
-                Case EnumClass.spStatictics.ClassificationMst
+                Case iEnumClass.spStatictics.Classification
                     Return "ClassificationMst"
-                Case EnumClass.spStatictics.Gender
+                Case iEnumClass.spStatictics.Gender
                     Return "GenderMst"
-                Case EnumClass.spStatictics.MaritalStatus
+                Case iEnumClass.spStatictics.MaritalStatus
                     Return "MaritalStatusMst"
-                Case EnumClass.spStatictics.FateStatus
+                Case iEnumClass.spStatictics.FateStatus
                     Return "FateStatusMst"
-                Case EnumClass.spStatictics.SocialStatus
+                Case iEnumClass.spStatictics.SocialStatus
                     Return "SocialStatusMst"
-                Case EnumClass.spStatictics.Residency
+                Case iEnumClass.spStatictics.Residency
                     Return "ResidencyMst"
-                Case EnumClass.spStatictics.Employment
+                Case iEnumClass.spStatictics.Employment
                     Return "EmploymentMst"
-                Case EnumClass.spStatictics.EducationLevel
+                Case iEnumClass.spStatictics.EducationLevel
                     Return "EducationLevelMst"
-                Case EnumClass.spStatictics.PostalCodes
+                Case iEnumClass.spStatictics.PostalCodes
                     Return "PostalCodesMst"
-                Case EnumClass.spStatictics.LegalForm
+                Case iEnumClass.spStatictics.LegalForm
                     Return "LegalFormMst"
-                Case EnumClass.spStatictics.BusinessStatus
+                Case iEnumClass.spStatictics.BusinessStatus
                     Return "BusinessStatusMst"
-                Case EnumClass.spStatictics.IndustrySector
+                Case iEnumClass.spStatictics.IndustrySector
                     Return "IndustrySectorMst"
-                Case EnumClass.spStatictics.NegativeStatus
+                Case iEnumClass.spStatictics.NegativeStatus
                     Return "NegativeStatusMst"
-                Case EnumClass.spStatictics.NoOfEmployees
+                Case iEnumClass.spStatictics.NoOfEmployees
                     Return "NoOfEmployeesMst"
-                Case EnumClass.spStatictics.TransferStatus
+                Case iEnumClass.spStatictics.TransferStatus
                     Return "TransferStatusMst"
-                Case EnumClass.spStatictics.TypeOfContract
+                Case iEnumClass.spStatictics.TypeOfContract
                     Return "TypeOfContractMst"
-                Case EnumClass.spStatictics.PurposeOfFinancing
+                Case iEnumClass.spStatictics.PurposeOfFinancing
                     Return "PurposeOfFinancingMst"
-                Case EnumClass.spStatictics.TypeOfPaymentPeriod
+                Case iEnumClass.spStatictics.TypeOfPaymentPeriod
                     Return "TypeOfPaymentPeriodMst"
-                Case EnumClass.spStatictics.CollateralType
+                Case iEnumClass.spStatictics.CollateralType
                     Return "CollateralTypeMst"
-                Case EnumClass.spStatictics.NegativeStatusOfContract
+                Case iEnumClass.spStatictics.NegativeStatusOfContract
                     Return "NegativeStatusOfContractMst"
-                Case EnumClass.spStatictics.PhaseOfContract
+                Case iEnumClass.spStatictics.PhaseOfContract
                     Return "PhaseOfContractMst"
-                Case EnumClass.spStatictics.ContractStatus
+                Case iEnumClass.spStatictics.ContractStatus
                     Return "ContractStatusMst"
-                Case EnumClass.spStatictics.CIBILRelation
+                Case iEnumClass.spStatictics.CIBILRelation
                     Return "CIBILRelationMst"
-                Case EnumClass.spStatictics.CIBILCurrency
+                Case iEnumClass.spStatictics.CIBILCurrency
                     Return "CIBILCurrencyMst"
-                Case EnumClass.spStatictics.FundSupporter
+                Case iEnumClass.spStatictics.FundSupporter
                     Return "FundSupporter"
                 Case Else
                     Return ""
@@ -704,31 +704,31 @@ savedata:
             rTable = Nothing
         End Try
     End Function
-    Public Function GetAutoNo(ByVal StatCode As EnumClass.spStatictics, Optional ByVal pSkipLangId As Boolean = False) As Integer
+    Public Function GetAutoNo(ByVal StatCode As iEnumClass.spStatictics, Optional ByVal pSkipLangId As Boolean = False) As Integer
         Dim rTable As New DataTable, strSql As String = "", tblName As String = Me.TableName(StatCode)
         Dim langid As String = "", VDate As String = String.Empty
         Try
             langid = Threading.Thread.CurrentThread.CurrentUICulture.TextInfo.CultureName
             If pSkipLangId = True Then
                 If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
-                    If StatCode = EnumClass.spStatictics.DirectChargesMaster Then
+                    If StatCode = iEnumClass.spStatictics.DirectChargesMaster Then
                         strSql = " select nvl(max(ChargesNo),0)+1 as code from " & tblName
-                    ElseIf StatCode = EnumClass.spStatictics.ClassificationCode Then
+                    ElseIf StatCode = iEnumClass.spStatictics.Classification Then
                         strSql = " select nvl(max(code),0)+1 as code from " & tblName & " where Code < 100 "
                     Else
                         strSql = " select nvl(max(code),0)+1 as code from " & tblName
                     End If
                 Else
-                    If StatCode = EnumClass.spStatictics.DirectChargesMaster Then
+                    If StatCode = iEnumClass.spStatictics.DirectChargesMaster Then
                         strSql = " select isnull(max(ChargesNo),0)+1 as code from " & tblName
-                    ElseIf StatCode = EnumClass.spStatictics.ClassificationCode Then
+                    ElseIf StatCode = iEnumClass.spStatictics.Classification Then
                         strSql = " select isnull(max(code),0)+1 as code from " & tblName & " where Code < 100 "
                     Else
                         strSql = " select isnull(max(code),0)+1 as code from " & tblName
                     End If
                 End If
             Else
-                If StatCode = EnumClass.spStatictics.ClassificationCode Then
+                If StatCode = iEnumClass.spStatictics.Classification Then
                     If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                         strSql = " select nvl(max(code),0)+1 as code from " & tblName & " where UPPER(langid) = '" & langid.ToUpper & "' and code < 100 "
                     Else
@@ -783,7 +783,7 @@ savedata:
                 End If
 
                 If DBType = EnumClass.DataBaseTypeEnum.SQLServer Then
-                    sQry = "select * into " & tblName & " from  " & TableName(EnumClass.spStatictics.FDRatePatternMaster) & "  where UPPER(langid) = 'EN-US' and Applicable  in (0," & pApplication & ")"
+                    sQry = "select * into " & tblName & " from  " & TableName(iEnumClass.spStatictics.FDRatePattern) & "  where UPPER(langid) = 'EN-US' and Applicable  in (0," & pApplication & ")"
 
                     If Freq = 1 Then
                         sQry = sQry & " and Monthly=1"
@@ -815,12 +815,12 @@ savedata:
                     'if langid is not en-us then update decription & langid from langid file
                     If langid.Trim.ToUpper <> "EN-US" Then
                         sQry = "update " & tblName & " set descr = f2.descr, langid = f2.langid from " &
-                              tblName & " f1, " & TableName(EnumClass.spStatictics.FDRatePatternMaster) & " f2" &
+                              tblName & " f1, " & TableName(iEnumClass.spStatictics.FDRatePattern) & " f2" &
                               " where UPPER(f2.langid) = '" & langid.ToUpper & "' and f1.code = f2.code"
                         ExecuteQuery(sQry, False, 180)
                     End If
                 ElseIf DBType = EnumClass.DataBaseTypeEnum.Oracle Then
-                    sQry = "CREATE TABLE " & tblName & " AS SELECT * From  " & TableName(EnumClass.spStatictics.FDRatePatternMaster) & "  where UPPER(langid) = 'EN-US' and Applicable  in (0," & pApplication & ")"
+                    sQry = "CREATE TABLE " & tblName & " AS SELECT * From  " & TableName(iEnumClass.spStatictics.FDRatePattern) & "  where UPPER(langid) = 'EN-US' and Applicable  in (0," & pApplication & ")"
 
                     If Freq = 1 Then
                         sQry = sQry & " and Monthly=1"
@@ -847,9 +847,9 @@ savedata:
 
                     'if langid is not en-us then update decription & langid from langid file
                     If langid.Trim.ToUpper <> "EN-US" Then
-                        sQry = "update " & tblName & " f1 set (f1.descr,f1.langid) = (select f2.descr ,f2.langid from " & TableName(EnumClass.spStatictics.FDRatePatternMaster) & " f2" &
+                        sQry = "update " & tblName & " f1 set (f1.descr,f1.langid) = (select f2.descr ,f2.langid from " & TableName(iEnumClass.spStatictics.FDRatePattern) & " f2" &
                                 " where UPPER(f2.langid) = '" & langid.ToUpper & "' and f1.code = f2.code)" &
-                                "  where f1.code in (select f2.code from " & TableName(EnumClass.spStatictics.FDRatePatternMaster) & " f2 where  UPPER(f2.langid) = '" & langid.ToUpper & "')"
+                                "  where f1.code in (select f2.code from " & TableName(iEnumClass.spStatictics.FDRatePattern) & " f2 where  UPPER(f2.langid) = '" & langid.ToUpper & "')"
                         ExecuteQuery(sQry, False, 180)
                     End If
                 End If
@@ -872,25 +872,25 @@ savedata:
             Throw basGen.VSTLError(ex, "GetFdRatePatternFreqWise", gModuleName, True)
         End Try
     End Function
-    Public Function GetNewName(ByVal StatCode As EnumClass.spStatictics, ByVal code As Integer) As DataTable
+    Public Function GetNewName(ByVal StatCode As iEnumClass.spStatictics, ByVal code As Integer) As DataTable
 
         Try
             Dim sQuery As String
-            If StatCode = EnumClass.spStatictics.RejectReasonMaster Or StatCode = EnumClass.spStatictics.Designation OrElse
-                StatCode = EnumClass.spStatictics.RoleOfCustomer OrElse
-                StatCode = EnumClass.spStatictics.ClassificationMst OrElse StatCode = EnumClass.spStatictics.Gender OrElse
-                StatCode = EnumClass.spStatictics.MaritalStatus OrElse StatCode = EnumClass.spStatictics.FateStatus OrElse
-                StatCode = EnumClass.spStatictics.SocialStatus OrElse StatCode = EnumClass.spStatictics.Residency OrElse
-                StatCode = EnumClass.spStatictics.Employment OrElse StatCode = EnumClass.spStatictics.EducationLevel OrElse
-                StatCode = EnumClass.spStatictics.PostalCodes OrElse StatCode = EnumClass.spStatictics.LegalForm OrElse
-                StatCode = EnumClass.spStatictics.BusinessStatus OrElse StatCode = EnumClass.spStatictics.IndustrySector OrElse
-                StatCode = EnumClass.spStatictics.NegativeStatus OrElse StatCode = EnumClass.spStatictics.NoOfEmployees OrElse
-                StatCode = EnumClass.spStatictics.TransferStatus OrElse StatCode = EnumClass.spStatictics.TypeOfContract OrElse
-                StatCode = EnumClass.spStatictics.PurposeOfFinancing OrElse StatCode = EnumClass.spStatictics.TypeOfPaymentPeriod OrElse
-                StatCode = EnumClass.spStatictics.CollateralType OrElse StatCode = EnumClass.spStatictics.NegativeStatusOfContract OrElse
-                StatCode = EnumClass.spStatictics.PhaseOfContract OrElse StatCode = EnumClass.spStatictics.ContractStatus OrElse
-                StatCode = EnumClass.spStatictics.CIBILRelation OrElse StatCode = EnumClass.spStatictics.CIBILCurrency OrElse
-                StatCode = EnumClass.spStatictics.FundSupporter Then
+            If StatCode = iEnumClass.spStatictics.RejectReasonMaster Or StatCode = iEnumClass.spStatictics.Designation OrElse
+                StatCode = iEnumClass.spStatictics.RoleOfCustomer OrElse
+                StatCode = iEnumClass.spStatictics.Classification OrElse StatCode = iEnumClass.spStatictics.Gender OrElse
+                StatCode = iEnumClass.spStatictics.MaritalStatus OrElse StatCode = iEnumClass.spStatictics.FateStatus OrElse
+                StatCode = iEnumClass.spStatictics.SocialStatus OrElse StatCode = iEnumClass.spStatictics.Residency OrElse
+                StatCode = iEnumClass.spStatictics.Employment OrElse StatCode = iEnumClass.spStatictics.EducationLevel OrElse
+                StatCode = iEnumClass.spStatictics.PostalCodes OrElse StatCode = iEnumClass.spStatictics.LegalForm OrElse
+                StatCode = iEnumClass.spStatictics.BusinessStatus OrElse StatCode = iEnumClass.spStatictics.IndustrySector OrElse
+                StatCode = iEnumClass.spStatictics.NegativeStatus OrElse StatCode = iEnumClass.spStatictics.NoOfEmployees OrElse
+                StatCode = iEnumClass.spStatictics.TransferStatus OrElse StatCode = iEnumClass.spStatictics.TypeOfContract OrElse
+                StatCode = iEnumClass.spStatictics.PurposeOfFinancing OrElse StatCode = iEnumClass.spStatictics.TypeOfPaymentPeriod OrElse
+                StatCode = iEnumClass.spStatictics.CollateralType OrElse StatCode = iEnumClass.spStatictics.NegativeStatusOfContract OrElse
+                StatCode = iEnumClass.spStatictics.PhaseOfContract OrElse StatCode = iEnumClass.spStatictics.ContractStatus OrElse
+                StatCode = iEnumClass.spStatictics.CIBILRelation OrElse StatCode = iEnumClass.spStatictics.CIBILCurrency OrElse
+                StatCode = iEnumClass.spStatictics.FundSupporter Then
                 sQuery = dbHelper.GetSelectQuery(TableName(StatCode)) + " WHERE  Code = " & code
             Else
                 sQuery = dbHelper.GetSelectQuery(TableName(StatCode)) + " WHERE UPPER(LangID) = 'EN-US'  AND Code = " & code
@@ -901,7 +901,7 @@ savedata:
         End Try
 
     End Function
-    Public Function GetRecordLang(ByVal StatCode As EnumClass.spStatictics, ByVal Code As Short, ByRef plang As String) As DataTable
+    Public Function GetRecordLang(ByVal StatCode As iEnumClass.spStatictics, ByVal Code As Short, ByRef plang As String) As DataTable
 
 
         Try
@@ -910,18 +910,18 @@ savedata:
 
             Select Case StatCode
 
-                Case EnumClass.spStatictics.StateMaster, EnumClass.spStatictics.RejectReasonMaster, EnumClass.spStatictics.IBBillPayCompany,
-                    EnumClass.spStatictics.IBFeesPayInstitution, EnumClass.spStatictics.IBPilgrim, EnumClass.spStatictics.IBInsuranceCompany,
-                    EnumClass.spStatictics.LoanGuarantee, EnumClass.spStatictics.PatternMaster,
-                    EnumClass.spStatictics.Designation, EnumClass.spStatictics.RoleOfCustomer, EnumClass.spStatictics.ClassificationMst,
-                    EnumClass.spStatictics.Gender, EnumClass.spStatictics.MaritalStatus, EnumClass.spStatictics.FateStatus,
-                    EnumClass.spStatictics.SocialStatus, EnumClass.spStatictics.Residency, EnumClass.spStatictics.Employment,
-                    EnumClass.spStatictics.EducationLevel, EnumClass.spStatictics.PostalCodes, EnumClass.spStatictics.LegalForm,
-                    EnumClass.spStatictics.BusinessStatus, EnumClass.spStatictics.IndustrySector, EnumClass.spStatictics.NegativeStatus,
-                    EnumClass.spStatictics.NoOfEmployees, EnumClass.spStatictics.TransferStatus, EnumClass.spStatictics.TypeOfContract,
-                    EnumClass.spStatictics.PurposeOfFinancing, EnumClass.spStatictics.TypeOfPaymentPeriod, EnumClass.spStatictics.CollateralType,
-                    EnumClass.spStatictics.NegativeStatusOfContract, EnumClass.spStatictics.PhaseOfContract, EnumClass.spStatictics.ContractStatus,
-                    EnumClass.spStatictics.CIBILRelation, EnumClass.spStatictics.CIBILCurrency, EnumClass.spStatictics.FundSupporter
+                Case iEnumClass.spStatictics.StateMaster, iEnumClass.spStatictics.RejectReasonMaster, iEnumClass.spStatictics.IBBillPayCompany,
+                    iEnumClass.spStatictics.IBFeesPayInstitution, iEnumClass.spStatictics.IBPilgrim, iEnumClass.spStatictics.IBInsuranceCompany,
+                    iEnumClass.spStatictics.LoanGuarantee, iEnumClass.spStatictics.PatternMaster,
+                    iEnumClass.spStatictics.Designation, iEnumClass.spStatictics.RoleOfCustomer, iEnumClass.spStatictics.Classification,
+                    iEnumClass.spStatictics.Gender, iEnumClass.spStatictics.MaritalStatus, iEnumClass.spStatictics.FateStatus,
+                    iEnumClass.spStatictics.SocialStatus, iEnumClass.spStatictics.Residency, iEnumClass.spStatictics.Employment,
+                    iEnumClass.spStatictics.EducationLevel, iEnumClass.spStatictics.PostalCodes, iEnumClass.spStatictics.LegalForm,
+                    iEnumClass.spStatictics.BusinessStatus, iEnumClass.spStatictics.IndustrySector, iEnumClass.spStatictics.NegativeStatus,
+                    iEnumClass.spStatictics.NoOfEmployees, iEnumClass.spStatictics.TransferStatus, iEnumClass.spStatictics.TypeOfContract,
+                    iEnumClass.spStatictics.PurposeOfFinancing, iEnumClass.spStatictics.TypeOfPaymentPeriod, iEnumClass.spStatictics.CollateralType,
+                    iEnumClass.spStatictics.NegativeStatusOfContract, iEnumClass.spStatictics.PhaseOfContract, iEnumClass.spStatictics.ContractStatus,
+                    iEnumClass.spStatictics.CIBILRelation, iEnumClass.spStatictics.CIBILCurrency, iEnumClass.spStatictics.FundSupporter
 
                     sQry = dbHelper.GetSelectQuery(TableName(StatCode)) + " WHERE Code = " & CInt(Code) & " "
 
@@ -936,25 +936,25 @@ savedata:
             Throw basGen.VSTLError(ex, "GetRecordLang", gModuleName, True)
         End Try
     End Function
-    Public Function GetRecordEnUS(ByVal StatCode As EnumClass.spStatictics, ByVal Code As Short) As DataTable
+    Public Function GetRecordEnUS(ByVal StatCode As iEnumClass.spStatictics, ByVal Code As Short) As DataTable
         Try
 
             Dim sQry As String
 
             Select Case StatCode
 
-                Case EnumClass.spStatictics.StateMaster, EnumClass.spStatictics.RejectReasonMaster, EnumClass.spStatictics.IBBillPayCompany,
-                    EnumClass.spStatictics.IBFeesPayInstitution, EnumClass.spStatictics.IBPilgrim, EnumClass.spStatictics.IBInsuranceCompany,
-                    EnumClass.spStatictics.LoanGuarantee, EnumClass.spStatictics.PatternMaster, EnumClass.spStatictics.IBCConditions,
-                    EnumClass.spStatictics.Designation, EnumClass.spStatictics.RoleOfCustomer, EnumClass.spStatictics.ClassificationMst,
-                    EnumClass.spStatictics.Gender, EnumClass.spStatictics.MaritalStatus, EnumClass.spStatictics.FateStatus,
-                    EnumClass.spStatictics.SocialStatus, EnumClass.spStatictics.Residency, EnumClass.spStatictics.Employment,
-                    EnumClass.spStatictics.EducationLevel, EnumClass.spStatictics.PostalCodes, EnumClass.spStatictics.LegalForm,
-                    EnumClass.spStatictics.BusinessStatus, EnumClass.spStatictics.IndustrySector, EnumClass.spStatictics.NegativeStatus,
-                    EnumClass.spStatictics.NoOfEmployees, EnumClass.spStatictics.TransferStatus, EnumClass.spStatictics.TypeOfContract,
-                    EnumClass.spStatictics.PurposeOfFinancing, EnumClass.spStatictics.TypeOfPaymentPeriod, EnumClass.spStatictics.CollateralType,
-                    EnumClass.spStatictics.NegativeStatusOfContract, EnumClass.spStatictics.PhaseOfContract, EnumClass.spStatictics.ContractStatus,
-                    EnumClass.spStatictics.CIBILRelation, EnumClass.spStatictics.CIBILCurrency, EnumClass.spStatictics.FundSupporter
+                Case iEnumClass.spStatictics.StateMaster, iEnumClass.spStatictics.RejectReasonMaster, iEnumClass.spStatictics.IBBillPayCompany,
+                    iEnumClass.spStatictics.IBFeesPayInstitution, iEnumClass.spStatictics.IBPilgrim, iEnumClass.spStatictics.IBInsuranceCompany,
+                    iEnumClass.spStatictics.LoanGuarantee, iEnumClass.spStatictics.PatternMaster, iEnumClass.spStatictics.IBCConditions,
+                    iEnumClass.spStatictics.Designation, iEnumClass.spStatictics.RoleOfCustomer, iEnumClass.spStatictics.Classification,
+                    iEnumClass.spStatictics.Gender, iEnumClass.spStatictics.MaritalStatus, iEnumClass.spStatictics.FateStatus,
+                    iEnumClass.spStatictics.SocialStatus, iEnumClass.spStatictics.Residency, iEnumClass.spStatictics.Employment,
+                    iEnumClass.spStatictics.EducationLevel, iEnumClass.spStatictics.PostalCodes, iEnumClass.spStatictics.LegalForm,
+                    iEnumClass.spStatictics.BusinessStatus, iEnumClass.spStatictics.IndustrySector, iEnumClass.spStatictics.NegativeStatus,
+                    iEnumClass.spStatictics.NoOfEmployees, iEnumClass.spStatictics.TransferStatus, iEnumClass.spStatictics.TypeOfContract,
+                    iEnumClass.spStatictics.PurposeOfFinancing, iEnumClass.spStatictics.TypeOfPaymentPeriod, iEnumClass.spStatictics.CollateralType,
+                    iEnumClass.spStatictics.NegativeStatusOfContract, iEnumClass.spStatictics.PhaseOfContract, iEnumClass.spStatictics.ContractStatus,
+                    iEnumClass.spStatictics.CIBILRelation, iEnumClass.spStatictics.CIBILCurrency, iEnumClass.spStatictics.FundSupporter
                     sQry = dbHelper.GetSelectQuery(TableName(StatCode)) + " WHERE Code = " & CInt(Code) & " "
                 Case Else
                     sQry = dbHelper.GetSelectQuery(TableName(StatCode)) + " WHERE Code = " & CInt(Code) & " AND UPPER(LangID) = 'EN-US'"
@@ -965,23 +965,23 @@ savedata:
             Throw basGen.VSTLError(ex, "GetRecordEnUS", gModuleName, True)
         End Try
     End Function
-    Public Function GetRecordNotEnUS(ByVal StatCode As EnumClass.spStatictics, ByVal Code As Short) As DataTable
+    Public Function GetRecordNotEnUS(ByVal StatCode As iEnumClass.spStatictics, ByVal Code As Short) As DataTable
         Try
 
             Dim sQry As String
             Select Case StatCode
-                Case EnumClass.spStatictics.StateMaster, EnumClass.spStatictics.RejectReasonMaster, EnumClass.spStatictics.IBBillPayCompany,
-                    EnumClass.spStatictics.IBFeesPayInstitution, EnumClass.spStatictics.IBPilgrim, EnumClass.spStatictics.IBInsuranceCompany,
-                    EnumClass.spStatictics.LoanGuarantee,
-                    EnumClass.spStatictics.Designation, EnumClass.spStatictics.RoleOfCustomer, EnumClass.spStatictics.ClassificationMst,
-                    EnumClass.spStatictics.Gender, EnumClass.spStatictics.MaritalStatus, EnumClass.spStatictics.FateStatus,
-                    EnumClass.spStatictics.SocialStatus, EnumClass.spStatictics.Residency, EnumClass.spStatictics.Employment,
-                    EnumClass.spStatictics.EducationLevel, EnumClass.spStatictics.PostalCodes, EnumClass.spStatictics.LegalForm,
-                    EnumClass.spStatictics.BusinessStatus, EnumClass.spStatictics.IndustrySector, EnumClass.spStatictics.NegativeStatus,
-                    EnumClass.spStatictics.NoOfEmployees, EnumClass.spStatictics.TransferStatus, EnumClass.spStatictics.TypeOfContract,
-                    EnumClass.spStatictics.PurposeOfFinancing, EnumClass.spStatictics.TypeOfPaymentPeriod, EnumClass.spStatictics.CollateralType,
-                    EnumClass.spStatictics.NegativeStatusOfContract, EnumClass.spStatictics.PhaseOfContract, EnumClass.spStatictics.ContractStatus,
-                    EnumClass.spStatictics.CIBILRelation, EnumClass.spStatictics.CIBILCurrency, EnumClass.spStatictics.FundSupporter
+                Case iEnumClass.spStatictics.StateMaster, iEnumClass.spStatictics.RejectReasonMaster, iEnumClass.spStatictics.IBBillPayCompany,
+                    iEnumClass.spStatictics.IBFeesPayInstitution, iEnumClass.spStatictics.IBPilgrim, iEnumClass.spStatictics.IBInsuranceCompany,
+                    iEnumClass.spStatictics.LoanGuarantee,
+                    iEnumClass.spStatictics.Designation, iEnumClass.spStatictics.RoleOfCustomer, iEnumClass.spStatictics.Classification,
+                    iEnumClass.spStatictics.Gender, iEnumClass.spStatictics.MaritalStatus, iEnumClass.spStatictics.FateStatus,
+                    iEnumClass.spStatictics.SocialStatus, iEnumClass.spStatictics.Residency, iEnumClass.spStatictics.Employment,
+                    iEnumClass.spStatictics.EducationLevel, iEnumClass.spStatictics.PostalCodes, iEnumClass.spStatictics.LegalForm,
+                    iEnumClass.spStatictics.BusinessStatus, iEnumClass.spStatictics.IndustrySector, iEnumClass.spStatictics.NegativeStatus,
+                    iEnumClass.spStatictics.NoOfEmployees, iEnumClass.spStatictics.TransferStatus, iEnumClass.spStatictics.TypeOfContract,
+                    iEnumClass.spStatictics.PurposeOfFinancing, iEnumClass.spStatictics.TypeOfPaymentPeriod, iEnumClass.spStatictics.CollateralType,
+                    iEnumClass.spStatictics.NegativeStatusOfContract, iEnumClass.spStatictics.PhaseOfContract, iEnumClass.spStatictics.ContractStatus,
+                    iEnumClass.spStatictics.CIBILRelation, iEnumClass.spStatictics.CIBILCurrency, iEnumClass.spStatictics.FundSupporter
                     sQry = dbHelper.GetSelectQuery(TableName(StatCode)) + " WHERE Code = " & CInt(Code) & " "
                 Case Else
                     sQry = dbHelper.GetSelectQuery(TableName(StatCode)) + " WHERE Code = " & CInt(Code) & " AND UPPER(LangID) = 'EN-US'"
@@ -991,10 +991,10 @@ savedata:
             Throw basGen.VSTLError(ex, "GetRecordNotEnUS", gModuleName, True)
         End Try
     End Function
-    Public Function GetRecordLangid(ByVal StatCode As EnumClass.spStatictics, ByVal Code As Short, ByRef PDescr As String, ByRef pLangid As String) As DataTable
+    Public Function GetRecordLangid(ByVal StatCode As iEnumClass.spStatictics, ByVal Code As Short, ByRef PDescr As String, ByRef pLangid As String) As DataTable
         Dim sqry As String
         Try
-            If StatCode = EnumClass.spStatictics.StateMaster Then
+            If StatCode = iEnumClass.spStatictics.StateMaster Then
                 sqry = dbHelper.GetSelectQuery(TableName(StatCode)) + " WHERE Code = " & CInt(Code) & " AND " _
                 + " Name = '" & Replace(PDescr, "'", "''") & "'"
             Else
@@ -1164,7 +1164,7 @@ savedata:
             lobjAccess_data = Nothing
         End Try
     End Function
-    Public Function getRiskLevelandPoints(ByVal intcode As Integer, ByVal EnumTableNumber As EnumClass.spStatictics, ByRef intRiskType As Integer) As Integer
+    Public Function getRiskLevelandPoints(ByVal intcode As Integer, ByVal EnumTableNumber As iEnumClass.spStatictics, ByRef intRiskType As Integer) As Integer
 
         Dim strQuery As String, dt As New DataTable
 

@@ -94,7 +94,7 @@ Public Class dTDODCCOntrol
 				' The left join keeps rules whose account type has no AccountType row, with
 				' AlphaCode null.
 				SSQL = " SELECT     FDOD.AcType,FDOD.CurrencyCode, FDOD.Margin, FDOD.BaseIntRate, FDOD.MinIntRate, FDOD.MaxIntRate, FDOD.MinMargin, " & "FDOD.MaxMargin, FDOD.ODOnOtherFD, " & " FDOD.ODOnGovtSecurity, FDOD.NoOfInstallments, FDOD.NextInstAfterMonths, FDOD.InstType, FDOD.FinalAdjustment, FDOD.PrematureIntRate, " & " FDOD.InstDateAsMatDate, AT.AlphaCode " & " FROM         FDODControl  FDOD LEFT OUTER JOIN " & " AccountType  AT ON FDOD.AcType = AT.Code"
-			ElseIf DBType = EnumClass.DataBaseTypeEnum.SQL Then
+			ElseIf DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
 				SSQL = " SELECT     FDOD.AcType,FDOD.CurrencyCode, FDOD.Margin, FDOD.BaseIntRate, FDOD.MinIntRate, FDOD.MaxIntRate, FDOD.MinMargin, " & "FDOD.MaxMargin, FDOD.ODOnOtherFD, " & " FDOD.ODOnGovtSecurity, FDOD.NoOfInstallments, FDOD.NextInstAfterMonths, FDOD.InstType, FDOD.FinalAdjustment, FDOD.PrematureIntRate, " & " FDOD.InstDateAsMatDate, AT.AlphaCode " & " FROM         FDODControl AS FDOD LEFT OUTER JOIN " & " AccountType AS AT ON FDOD.AcType = AT.Code"
 			End If
 			GetList = OpenDataTable(SSQL, TableName, True)

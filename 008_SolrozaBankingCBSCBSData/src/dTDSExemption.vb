@@ -143,7 +143,7 @@ Public Class dTDSExemption
 		Try
 			Dim sSql As String
 			If blnGetInterestAmount Then
-				If DBType = EnumClass.DataBaseTypeEnum.OracleClient Then
+				If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
 					' Builds a per-call table name from the 12-hour time and a number from 0 to
 					' 999. For example, 10:30:15 with Rnd giving 0.427 produces
 					' TmpFifteen103015427. Oracle uses a real table, so any leftover table with
@@ -156,7 +156,7 @@ Public Class dTDSExemption
 					tblNameForInterestCalc = "#TmpFifteen" & Now.ToString("hhmmss") & Int(Rnd() * 1000)
 				End If
 
-				If DBType = EnumClass.DataBaseTypeEnum.OleDbAccess Then
+				If DBType = EnumClass.DataBaseTypeEnum.MSACCESS Then
 					' Sums interest per account and deposit from transactions that are authorised,
 					' have a null or zero status, have CrDr below 4 and have type 21 or 26, within
 					' the receive-date and customer ranges.
@@ -170,7 +170,7 @@ Public Class dTDSExemption
 					  " and c.Code between " & pFromCustNo & " and " & pToCustNo & _
 					  " and m.CrDr<4 and (m.type=21 or m.type=26) group by m.acno,m.depositnumber "
 					ExecuteQuery(sSql, False, 180)
-				ElseIf DBType = EnumClass.DataBaseTypeEnum.OracleClient Then
+				ElseIf DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
 					sSql = "Create Table " + tblNameForInterestCalc + " as " + _
 					"select m.acno,m.depositnumber,nvl(sum(m.amount),0) as intamount " & _
 					  " from monthlytransactions m, customer c, accounts a, depositmaster d  " & _

@@ -203,7 +203,7 @@ Public Class dInterestProjection
             ' When mForGetrRecOnly is True nothing is written, and only the outstanding
             ' receivables below are read.
             If Not mForGetrRecOnly Then
-                If DBType = Enums.EnumClass.DataBaseTypeEnum.SQL Then
+                If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     ' Records tax receivable on the customer's closed deposits, rounded to whole
                     ' units: FiscalAmount 12,346 at mRate 10 gives 1,234.6, stored as 1,235. The
                     ' NOT IN clause skips deposit numbers the customer already has in
@@ -238,7 +238,7 @@ Public Class dInterestProjection
                                       " (Select  sum(TDSAmt) from TDSReceivable t  where(d.acno = t.acno And d.DepositNumber = t.DepositNo)) " & _
                                       " where d.status = 9 and" & _
                                       " nvl(fiscalamount,0) <> 0 and nvl(yearlytax,0) = 0  "
-                ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.SQL Then
+                ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     ' The SQL Server form takes TDSAmt from a joined receivable row rather than a
                     ' sum.
                     Qry = "Update Depositmaster set Yearlytax = t.TDSAmt " & _

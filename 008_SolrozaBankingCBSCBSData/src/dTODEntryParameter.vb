@@ -21,7 +21,7 @@ Public Class dTODEntryParameter
             Else
                 strSql = sQuery
             End If
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE_ Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
                 strSql = dbHelper.GetSelectQuery(TableName) & " WHERE ACTYPE = " & AcType
             End If
             Return OpenDataTable(strSql, TableName, True)
@@ -37,7 +37,7 @@ Public Class dTODEntryParameter
             ' On Oracle, AutoNo comes from the SEQ_TODENTRYPARAMETER sequence. Only the first row
             ' is numbered, so each save handles one row, and an empty table draws no sequence
             ' value.
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE_ Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
                 If rs.Rows.Count Then
                     NextNo = GetNextSequenceValue("SEQ_TODENTRYPARAMETER")
                     rs.Rows(0)("AutoNo") = NextNo
@@ -73,7 +73,7 @@ Public Class dTODEntryParameter
             ' sysdate on Oracle, getdate() elsewhere.
             strsql = "insert into LimitApproval (AcNo,LimitNumber,Amount,CurrencyCode,EntryOpr,EntryNode,EntryDatetime,Status) " & _
                       " values (" & pAcNo & "," & pLimitNo & "," & pAmount & ",'" & Replace(pCurrencyCode, "'", "''") & "'," & " " & pOpr & "," & pNode & _
-                      IIf(DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE_, ",sysdate", ",getdate()") & ",1)"
+                      IIf(DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE, ",sysdate", ",getdate()") & ",1)"
 
             ExecuteQuery(strsql, True, 180)
         Catch ex As Exception

@@ -1,4 +1,4 @@
-Imports iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports Microsoft.VisualBasic.Compatibility
 Imports System.Math
 Imports System.Runtime.InteropServices

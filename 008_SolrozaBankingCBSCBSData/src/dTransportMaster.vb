@@ -98,7 +98,7 @@ Public Class dTransportMaster
 		Try
 			' Rows with status NULL or 0 are treated as unauthorised. The NULL test is written
 			' per database: IsNull for SQL Server, nvl for Oracle.
-			If DBType = DataBaseTypeEnum.SQL Then
+			If DBType = DataBaseTypeEnum.SQLSERVER Then
 				' The left outer join keeps transporters whose operator has no users row. opr
 				' is then NULL.
 				sQuery = " Select code,transportname,City,b.Alphacode as opr" & _
@@ -113,7 +113,7 @@ Public Class dTransportMaster
 						" on  transportmaster.operator = b.code" & _
 						" Where (status is null or nvl(status,0)=0)"
 
-			ElseIf DBType = DataBaseTypeEnum.SQL Then
+			ElseIf DBType = DataBaseTypeEnum.SQLSERVER Then
 				sQuery = " Select code,transportname,City,b.Alphacode as opr" & _
 						" from transportmaster ,users B " & _
 						" Where transportmaster.operator = b.code(+)" & _

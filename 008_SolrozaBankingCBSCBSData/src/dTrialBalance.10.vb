@@ -12,7 +12,7 @@ Partial Public Class dTrialBalance
     Private Sub CreateTable()
         Dim strExec As String
         Try
-            If DBType = EnumClass.DataBaseTypeEnum.SQL Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 strExec = "if exists (select * from dbo.sysobjects where id = object_id(N'[dbo].[" & strMainTable & "]') and OBJECTPROPERTY(id, N'IsUserTable') = 1) drop table [dbo].[" & strMainTable & "]"
                 ExecuteQuery(strExec, False, 180)
                 ' LineType gets its default inline here, while the other defaults are added by the
@@ -75,7 +75,7 @@ Partial Public Class dTrialBalance
     Private Sub CreateTableNew()
         Dim strExec As String
         Try
-            If DBType = EnumClass.DataBaseTypeEnum.SQL Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 strExec = "if exists (select * from dbo.sysobjects where id = object_id(N'[dbo].[" & strMainTable & "]') and OBJECTPROPERTY(id, N'IsUserTable') = 1) drop table [dbo].[" & strMainTable & "]"
                 ExecuteQuery(strExec, False, 180)
                 strExec = "CREATE TABLE [dbo].[" & strMainTable & "] ([Acno] [int] NOT NULL , " & _

@@ -10,7 +10,7 @@ Imports System.Web.HttpContext
 Imports VSTLCommonFunctions.VSTLCommonFunctions
 Imports VstlCKBarcode128.CKBarCode
 Imports VstlTwoDBarCode
-Imports iCBSEnums.Enums
+Imports Solroza.Banking.CBS.Enums
 Imports CAPTCHA
 Imports System.Drawing.Drawing2D
 

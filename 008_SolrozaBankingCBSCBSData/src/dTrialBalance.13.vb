@@ -69,7 +69,7 @@ Partial Public Class dTrialBalance
                         "LineType Numeric(3) Default 0" &
                         ", CONSTRAINT PK_" & strDumyTableName & " PRIMARY KEY (Acno,SrNo)) "
 
-            ElseIf DBType = EnumClass.DataBaseTypeEnum.MSSQL Then
+            ElseIf DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 strTemp = "CREATE TABLE [" & strDumyTableName & "] (" &
                        "[Acno] [int] Default 0," &
                       "[Particulars] [varchar] (90) Default ' ', " &

@@ -25,7 +25,7 @@ Partial Public Class dTrialBalance
             ' always takes the path below.
             StoredProcedure = ExecuteByStoredProcedure(StoredProcedureType.VSTL_REPProfitLoss)
             If StoredProcedure = True Then
-                If DBType = DataBaseTypeEnum.SQL Then
+                If DBType = DataBaseTypeEnum.SQLSERVER Then
                     ' An upper bound of 7 gives eight parameters, which both the portrait and
                     ' landscape procedures receive.
                     ReDim paramList(7)

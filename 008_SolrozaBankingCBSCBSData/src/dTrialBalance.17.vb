@@ -132,13 +132,13 @@ Partial Public Class dTrialBalance
             daAdapter = New SqlClient.SqlDataAdapter
             ' For a DBType outside these four, the adapter built above is returned with no command
             ' attached.
-            If DBType = Enums.DataBaseTypeEnum.SQLServer Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLServer Then
                 daAdapter = New SqlClient.SqlDataAdapter(cmd)
-            ElseIf DBType = Enums.DataBaseTypeEnum.Oracle Then
+            ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                 daAdapter = New OracleClient.OracleDataAdapter(cmd)
-            ElseIf DBType = Enums.DataBaseTypeEnum.ODBC Then
+            ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.ODBC Then
                 daAdapter = New Odbc.OdbcDataAdapter(cmd)
-            ElseIf DBType = Enums.DataBaseTypeEnum.OleDb Then
+            ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.OleDb Then
                 daAdapter = New OleDb.OleDbDataAdapter(cmd)
             End If
             Return daAdapter
@@ -166,7 +166,7 @@ Partial Public Class dTrialBalance
             If ConfigurationManager.AppSettings.Get("OnlineTB") = "1" Then
                 blnIsCurrWorkDate = True
             End If
-            If DBType = Enums.DataBaseTypeEnum.Oracle Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                 ' The name carries the time down to the second on the 12-hour clock (hh), so it
                 ' can repeat. On Oracle it is an ordinary table, not a # temp table, and the drop
                 ' in Finally is what frees the name for a later run.
@@ -198,7 +198,7 @@ Partial Public Class dTrialBalance
                             End If
                         End If
                     End If
-                    If DBType = Enums.DataBaseTypeEnum.Oracle Then
+                    If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                         ' Only this path carries PendingClg; every other path sets pclg to 0, so
                         ' pending clearing counts only for all branches on the working date.
                         strQuery = "Create Table " & strTempTable & " AS Select a.Actype, a.Name, a.currencycode, G.BranchCode, G.Acno, NVL(G.ContraAcno,0) as ContraAcno, NVL(g.PendingClg,0) as pclg, NVL(g.ClearBalance,0) as rbal, a.OpeningBalance as opBal,G.BalanceSheetType, G.SubGroupAuto from " & strTblName & " G, accounts a where a.acno = g.acno and a.actype = 2 and NVL(a.status,0) <> 9 "
@@ -223,7 +223,7 @@ Partial Public Class dTrialBalance
                             End If
                         End If
                     End If
-                    If DBType = Enums.DataBaseTypeEnum.Oracle Then
+                    If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                         ' BalanceSheetType and SubGroupAuto come from GLPL through G2, joined on
                         ' AcNo. The final income and expense split relies on them.
                         strQuery = "Create Table " & strTempTable & " AS Select a.Actype, a.Name, a.currencycode, G.BranchCode, G.Acno, NVL(G.ContraAcno,0) as ContraAcno, 0 as pclg, g.ClosingBalance as rbal,g.OpeningBalance as opBal, G2.BalanceSheetType, G2.SubGroupAuto  " _
@@ -246,7 +246,7 @@ Partial Public Class dTrialBalance
             ' tables.
             If IsDate(pDate) And (IsDBNull(vHoWorkingDate) Or Not (pDate = vHoWorkingDate)) Then
                 If IsNothing(pBranchCode) Then
-                    If DBType = Enums.DataBaseTypeEnum.Oracle Then
+                    If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                         strQuery = "Create Table " & strTempTable & " AS Select a.Actype, a.Name, a.currencycode, G.BranchCode, G.Acno, " _
                                     & " NVL(G.ContraAcno,0) as ContraAcno, " _
                                      & " 0 as pclg, " _
@@ -273,7 +273,7 @@ Partial Public Class dTrialBalance
                         ' from Balances for pDate.
                         strTblName = "GLPL" & pDate.ToString("yyyy")
                         If CheckTableExists(strTblName, False) Then
-                            If DBType = Enums.DataBaseTypeEnum.Oracle Then
+                            If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                                 strQuery = "Create Table " & strTempTable & " AS Select a.Actype, a.Name, a.currencycode, G.BranchCode, G.Acno, " _
                                             & " NVL(G.ContraAcno,0) as ContraAcno, " _
                                              & " 0 as pclg, " _
@@ -301,7 +301,7 @@ Partial Public Class dTrialBalance
                     ' Added after the currency filter, because ORDER BY must close the statement.
                     strQuery &= " order by G.Acno, G.BranchCode "
                 Else
-                    If DBType = Enums.DataBaseTypeEnum.Oracle Then
+                    If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                         strQuery = "Create Table " & strTempTable & " AS Select a.Actype, a.Name, a.currencycode, G.BranchCode, G.Acno, " _
                                     & " NVL(G.ContraAcno,0) as ContraAcno, " _
                                      & " 0 as pclg, b.ClosingBalance as rbal,b.OpeningBalance as opBal, G2.BalanceSheetType, G2.SubGroupAuto   " _
@@ -327,7 +327,7 @@ Partial Public Class dTrialBalance
                         ' the year table and are not tied to pDate.
                         strTblName = "BranchGLPL" & pDate.ToString("yyyy")
                         If CheckTableExists(strTblName, False) Then
-                            If DBType = Enums.DataBaseTypeEnum.Oracle Then
+                            If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                                 strQuery = "Create Table " & strTempTable & " AS Select a.Actype, a.Name, a.currencycode, G.BranchCode, G.Acno, " _
                                     & " NVL(G.ContraAcno,0) as ContraAcno, " _
                                      & " 0 as pclg, G.ClosingBalance as rbal,G.OpeningBalance as opBal, G2.BalanceSheetType, G2.SubGroupAuto   " _
@@ -355,7 +355,7 @@ Partial Public Class dTrialBalance
             End If
 
             If pConsolidated And Not Trim(pConsoleCurrency) = "" Then
-                If DBType = Enums.DataBaseTypeEnum.Oracle Then
+                If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                     Dim strCurrTbl As String
                     Dim strCondition As String
                     strCurrTbl = "currency"
@@ -441,7 +441,7 @@ Partial Public Class dTrialBalance
                                     & " (Select -1 * Sum(rbal + pclg) from " & strTempTable & " where BalancesheetType = '" & BalanceSheetType.Expence & "') Expence, " _
                                     & " (Select Sum(rbal + pclg) from " & strTempTable & " where BalancesheetType = '" & BalanceSheetType.Income & "') Income "
 
-            If DBType = Enums.DataBaseTypeEnum.Oracle Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                 ' Oracle needs a FROM clause even for a select of scalar subqueries.
                 strQuery = strQuery & " From Dual"
             End If

@@ -6,7 +6,7 @@ Imports System.Web.HttpContext
 Imports System.Web
 Imports System.Transactions
 Imports System.Math
-Imports iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports iCBSData.ADOCommands
 Imports Solroza.Banking.CBS.Enums
 
@@ -43,7 +43,7 @@ Partial Public Class dTrialBalance
                         If objTBRow("AcNo") = objTrnRow("Acno") Then
                             ' CrDr values below CREDIT add to opbal and the rest subtract.
                             ' Example: opbal 5000 with a 1000 debit gives 6000.
-                            If objTrnRow("CrDr") < Enums.TransactionNatureEnum.CREDIT Then
+                            If objTrnRow("CrDr") < Enums.EnumClass.TransactionNatureEnum.CREDIT Then
                                 objTBRow("opbal") = objTBRow("opbal") + objTrnRow("Amount")
                             Else
                                 objTBRow("opbal") = objTBRow("opbal") - objTrnRow("Amount")

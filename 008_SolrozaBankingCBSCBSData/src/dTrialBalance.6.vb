@@ -284,7 +284,7 @@ Partial Public Class dTrialBalance
                                                 ' because each branch row is read as ds3("rbal").
                                                 ' Branch rows are also read by BranchCode and Name.
                                                 strExclBrcodes = "select bg.branchcode,br.name," & pAllBrCondition & " from " & strBranchGLPLName & " bg,branchmaster br, Accounts a where A.acno=bg.acno and bg.branchcode=br.code" & " and bg.acno=" & ds2("Acno")
-                                                If vBankNature = enumBankNature.enmBankNature_BranchBanking Then
+                                                If vBankNature = BankNatureEnum.enmBankNature_BranchBanking Then
                                                     If bInclExtensionCounter = True Then
                                                     Else
                                                         strExclBrcodes = strExclBrcodes & " and " & GetIsNullForSQL() & "(br.parentbranch,0) = 0 "
@@ -324,7 +324,7 @@ Partial Public Class dTrialBalance
                                                     End If
                                                 End If
 
-                                                If vBankNature = enumBankNature.enmBankNature_BranchBanking Then
+                                                If vBankNature = BankNatureEnum.enmBankNature_BranchBanking Then
                                                     If bInclExtensionCounter = True Then
                                                     Else
                                                         strExclBrcodes = strExclBrcodes & " and " & GetIsNullForSQL() & "(br.parentbranch,0) = 0 "

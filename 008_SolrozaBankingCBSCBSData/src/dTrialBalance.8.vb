@@ -45,7 +45,7 @@ Partial Public Class dTrialBalance
                 ' Server int column. Rows are unique only by SrNo, because Acno repeats across
                 ' heading, branch and total rows.
                 SQLstring = "CREATE TABLE " & strDumyTableName & " (Acno numeric(15),Particulars varchar2 (90) Default ' ', Amount numeric(19,4) ,SubTotal numeric(19,4) ,MainTotal numeric(19,4),SrNo Numeric(10), LineType Numeric(3), CONSTRAINT PK_" & strDumyTableName & " " & "PRIMARY KEY(Acno,SrNo))"
-            ElseIf DBType = EnumClass.DataBaseTypeEnum.MSSQLSERVER Then
+            ElseIf DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 SQLstring = "CREATE TABLE [" & strDumyTableName & "] ([Acno] [int] not NULL ,[Particulars] [varchar] (90) Default ' ', [Amount] [money] ,[SubTotal] [money] ,[MainTotal] [money],[SrNo] [int] , [LineType] [tinyint] CONSTRAINT [PK_" & strDumyTableName & "] PRIMARY KEY  CLUSTERED ([Acno],[SrNo])  ON [PRIMARY] )"
             End If
             ' The CREATE fails if a table of this name already exists.

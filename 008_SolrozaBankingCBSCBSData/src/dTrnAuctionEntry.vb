@@ -1,6 +1,6 @@
 #Region "Imports"
 Imports SolroZa.Banking.CBS.CBSData.Functions
-Imports iCBSEnums.Enums
+Imports Solroza.Banking.CBS.Enums
 Imports System.Data.OracleClient
 Imports System
 #End Region

@@ -128,7 +128,7 @@ Public Class dTrnAudit
             ' On Oracle the report query reads TrnAudit directly and always drops status 9. The
             ' bank nature, action code, message type, transaction mode, ATM id and currency
             ' filters below are applied only on the other path.
-            If DBType = EnumClass.DataBaseTypeEnum.dbOracle Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 ConStr = " select tr.Trndate,tr.BusinessDate,c.Pan as Pan ,tr.TerminalType ,tr.TrnOption,tr.AuditSrNo as Stan, " & _
                             " tr.RetrievalRefNo,tr.Acno,tr.Crdr,tr.Amount,tr.ActionCode , tr.Status,tr.MsgIdCode," & _
                             "case nvl(tr.Trnmode,0) when 0 then 'Online' when 1 then 'Offline' end trnMode,tr.CardNo " & _
@@ -199,12 +199,12 @@ Public Class dTrnAudit
                 ' conditions are added again at the outer query, against that copy.
                 If intDateType = 1 Then
                     Select Case DBType
-                        Case EnumClass.DataBaseTypeEnum.dbSQLServer
+                        Case EnumClass.DataBaseTypeEnum.SQLSERVER
                             ' On SQL Server the range covers the whole of each day, from 00:00:00
                             ' on the start date to 23:59:59 on the end date. On Oracle the bare
                             ' date strings are compared.
                             ConStr = ConStr & " and tr.trndate between '" & CDate(iStartDate).ToString(SQLDATEFORMAT(False)) & " 00:00:00' and '" & CDate(iEndDate).ToString(SQLDATEFORMAT(False)) & " 23:59:59'"
-                        Case EnumClass.DataBaseTypeEnum.dbOracle
+                        Case EnumClass.DataBaseTypeEnum.ORACLE
                             ConStr = ConStr & " and tr.trndate between '" & CDate(iStartDate).ToString(SQLDATEFORMAT(False)) & "' and '" & CDate(iEndDate).ToString(SQLDATEFORMAT(False)) & "'"
                     End Select
                 End If
@@ -245,9 +245,9 @@ Public Class dTrnAudit
 
             If intDateType = 1 Then
                 Select Case DBType
-                    Case EnumClass.DataBaseTypeEnum.dbSQLServer
+                    Case EnumClass.DataBaseTypeEnum.SQLSERVER
                         ConStr = ConStr & " and tr.trndate between '" & CDate(iStartDate).ToString(SQLDATEFORMAT(False)) & " 00:00:00' and '" & CDate(iEndDate).ToString(SQLDATEFORMAT(False)) & " 23:59:59'"
-                    Case EnumClass.DataBaseTypeEnum.dbOracle
+                    Case EnumClass.DataBaseTypeEnum.ORACLE
                         ConStr = ConStr & " and tr.trndate between '" & CDate(iStartDate).ToString(SQLDATEFORMAT(False)) & "' and '" & CDate(iEndDate).ToString(SQLDATEFORMAT(False)) & "'"
                 End Select
             End If

@@ -140,7 +140,7 @@ Public Class dTrnDocuments
                 sStr.Append(",AuthoTime=getdate()")
             End If
             sStr.Append(",AuthoNode=" & pAuthoNode)
-            If pAuthoType = TransactionPassRejectEnum.tpReject Then
+            If pAuthoType = TransactionPassRejectEnum.Reject Then
                 sStr.Append(",Status=9")
             End If
             ' The Authorised=0 guard leaves already decided documents untouched. If none of the

@@ -43,7 +43,7 @@ Public Class dTrnMultiplePayOrder
             For Each dr As DataRow In dt.Rows
                 ' AutoNo is filled from the sequence only for SQLClient. For other database types
                 ' the row keeps whatever AutoNo it already has.
-                If DBType = EnumClass.DataBaseTypeEnum.SQLClient Then
+                If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     dr.Item("AutoNo") = GetNextSequenceValue("SEQ_TrnMultiplePayOrders")
                 End If
                 dr.Item("BatchAuto") = BatchAuto

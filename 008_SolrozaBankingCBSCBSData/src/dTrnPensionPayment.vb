@@ -1,6 +1,6 @@
 Imports System.Data
 Imports System.Data.OracleClient
-Imports iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports Functions
 
 ''' <summary>

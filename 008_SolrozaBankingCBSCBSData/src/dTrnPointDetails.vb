@@ -1,7 +1,7 @@
 Imports System.Data
 Imports System.Data.OracleClient
 Imports System.Text.RegularExpressions
-Imports iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports Functions
 
 ''' <summary>

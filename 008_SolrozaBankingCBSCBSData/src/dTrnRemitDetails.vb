@@ -268,7 +268,7 @@ Public Class dTrnRemitDetails
             End If
             ' Only for RBI_CBS banking nature: rows with crdr 1 are listed only when their
             ' denominationflag is non-zero.
-            If getBankNature() = gEnumBankingNature.RBI_CBS Then
+            If getBankNature() = BankNatureEnum.RBI_CBS Then
                 sSql = sSql & " and (crdr <> 1 or (crdr = 1 and d.denominationflag <> 0)) "
             End If
             ' Auto range: a single bound selects just that auto, so From 50 alone gives Between 50
@@ -1058,7 +1058,7 @@ Public Class dTrnRemitDetails
             ' Both forms take one RemitParameters row per account for SchType, with no ordering.
             ' Sorting on PaymentDate puts NULL (unpaid) rows first on SQL Server and, by default,
             ' last on Oracle.
-            If DBType = EnumClass.DataBaseTypeEnum.ORACLE9i Then
+            If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 sSql = "Select t.InstrumentAlpha,t.AcNo,t.BranchCode,t.TrnDate," & _
                         "(Select DebitSchNo from RemitParameters where accountcode=t.acno and RowNum<2) as SchType" & _
                         " From TrnRemitDetails t " & _

@@ -1,4 +1,4 @@
-Imports Solroza.Banking.CBS.CBSEnums
+Imports Solroza.Banking.CBS.Enums
 
 ''' <summary>
 ''' Data access for TrnSuspiciousDetails rows, which are keyed by trade date, branch code and auto

@@ -1,5 +1,5 @@
 Imports System.Data.OracleClient
-Imports Solroza.Banking.CBS.CBSEnums
+Imports Solroza.Banking.CBS.Enums
 
 Public Class dTrnTellerReversals
     Inherits DataCommon

@@ -1,4 +1,4 @@
-Imports iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports System.Data
 Imports System.Data.OleDb
 Public Class dVATPattern

@@ -1,6 +1,6 @@
 Imports System.Data
 Imports System.Data.OleDb
-Imports iCBSEnums
+Imports Solroza.Banking.CBS.Enums
 
 Public Class dVaultBalances
 	Inherits DataCommon 

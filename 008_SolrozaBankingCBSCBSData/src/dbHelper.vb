@@ -1,5 +1,5 @@
 Imports Solroza.Banking.CBS.Functions
-Imports Solroza.Banking.CBS.ICBSEnums
+Imports Solroza.Banking.CBS.Enums
 Imports System.Data.OracleClient
 Imports CrystalDecisions.Shared
 Imports CrystalDecisions.CrystalReports.Engine
