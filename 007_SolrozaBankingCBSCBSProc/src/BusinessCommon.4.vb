@@ -6,8 +6,7 @@ Imports System.Web.HttpContext
 
 #Region " Start of BusinessCommon "
 Partial Public Class BusinessCommon
-    Inherits Solroza.Banking.CBS.DBInterface.AdoCmd
-    Implements White.Menus.DBDataControl.IDbDataRecordSelection
+    Inherits Solroza.Banking.CBS.CBSData.DataCommon
 
 #Region "GenerateLoanChgRecPayVoucher"
     Public Function GenerateLoanChgRecPayVoucher(ByVal pobjDaily As Object, ByVal intDailyAuto As Integer, _
@@ -256,7 +255,7 @@ Partial Public Class BusinessCommon
         Catch ex As Exception
             ' Any exception is rethrown wrapped with the method and class name. No voucher or
             ' balance written before the failure is reversed here.
-            Throw VSTLError(ex, "GenerateLoanChgRecPayVoucher", "BusinessCommon")
+            Throw LANVOVEXError(ex, "GenerateLoanChgRecPayVoucher", "BusinessCommon")
         Finally
             objAcMast = Nothing
             objAcType = Nothing

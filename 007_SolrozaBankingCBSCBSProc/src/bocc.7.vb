@@ -112,7 +112,7 @@ Partial Public Class bocc
                                                   chqdddate,
                                                   True, False, False, True, True, "", 0, Nothing, 0, False)
                      If Not fAcEntriesOnChqPurchase Then
-                        ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "msg1192") & bBillsCom.ErrorStr & "|"
+                        ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1192") & bBillsCom.ErrorStr & "|"
                      End If
                   End If
 
@@ -140,7 +140,7 @@ Partial Public Class bocc
                                                      chqdddate,
                                                      True, False, False, True, True, "", 0, Nothing, 0, False)
                      If Not fAcEntriesOnChqPurchase Then
-                        ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "msg1193") & bBillsCom.ErrorStr & "|"
+                        ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1193") & bBillsCom.ErrorStr & "|"
                      End If
                   End If
                   'If Postage is there 
@@ -166,7 +166,7 @@ Partial Public Class bocc
                                                      chqdddate,
                                                      True, False, False, True, True, "", 0, Nothing, 0, False)
                      If Not fAcEntriesOnChqPurchase Then
-                        ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "msg1194") & bBillsCom.ErrorStr & "|"
+                        ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1194") & bBillsCom.ErrorStr & "|"
                      End If
                   End If
 
@@ -193,7 +193,7 @@ Partial Public Class bocc
                                                      chqdddate,
                                                      True, False, False, True, True, "", 0, Nothing, 0, False)
                      If Not fAcEntriesOnChqPurchase Then
-                        ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "msg1195") & bBillsCom.ErrorStr & "|"
+                        ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1195") & bBillsCom.ErrorStr & "|"
                      End If
                   End If
                End If
@@ -412,7 +412,7 @@ Partial Public Class bocc
       Catch exc As Exception
          ' Any exception is rethrown wrapped with the method and module names. ErrorStr carries
          ' only the failures reported as False.
-         Throw VSTLError(exc, "fAcEntriesOnChqPurchase", g_modName)
+         Throw LANVOVEXError(exc, "fAcEntriesOnChqPurchase", g_modName)
       Finally
          bBillsCom = Nothing
          bBillsCtrl = Nothing
@@ -457,7 +457,7 @@ Partial Public Class bocc
          End With
          Return Nothing
       Catch ex As Exception
-         Throw VSTLError(ex, "AddDataToProvTable", g_modName)
+         Throw LANVOVEXError(ex, "AddDataToProvTable", g_modName)
       Finally
          docc = Nothing
       End Try
