@@ -3175,6 +3175,9 @@ Public Class EnumClass
         EQUATED_PRINCIPAL_AMOUNT
     End Enum
 
+    Public Class ImpDailyAscii
+    End Class
+
     Public Enum InstitutionTypeEnum
         Corporate
     End Enum
