@@ -119,7 +119,7 @@ Partial Public Class BusinessCommon
                                     .TrnAuto = 0
                                     .EntryTime = Now
                                     .AuthorisationTime = Now
-                                    .Authorised = YesNo.Yes
+                                    .Authorised = YesNoEnum.Yes
                                     .DenominationFlag = 0
                                     If objDaily.Amount <> 0 Then
                                         If Not objDaily.InsertUpdateRecord(DataUpdateEnum.InsertMode) Then
@@ -191,7 +191,7 @@ Partial Public Class BusinessCommon
                                 .TrnAuto = 0
                                 .EntryTime = Now
                                 .AuthorisationTime = Now
-                                .Authorised = YesNo.Yes
+                                .Authorised = YesNoEnum.Yes
                                 .DenominationFlag = 0
                                 If objDaily.Amount <> 0 Then
                                     If Not objDaily.InsertUpdateRecord(DataUpdateEnum.InsertMode) Then
