@@ -373,6 +373,11 @@ Public Class EnumClass
         InternetTransferToRegisteredBenepaidToBanks
         InternetTransferToRegisteredBenepaidToOthers
         InternetTransferToRegisteredBenepaidToInsurance
+        LoanOverdue
+        LoanMaturity
+        ACCOUNTOPENED
+        ScheduleInstructionnotExecuted
+        LetterofCreditexpirydate
     End Enum
 
     Public Enum AlertTypesEnum
@@ -1377,6 +1382,20 @@ Public Class EnumClass
         iICCCOntrol
     End Enum
 
+    Public Enum BILLSCTRLTYPE
+        OCC
+        OBC
+        LCP
+        ICC
+        IBC
+        CollectionCharges
+        DemandBillRemittance
+        COMM
+        DD
+        MT
+        HomeCurrChequeRemittance
+    End Enum
+
     Public Enum BookingClgTrnOption
         CMSTrn
         [Return]
@@ -2357,6 +2376,7 @@ Public Class EnumClass
         OBDC
         Remittance
         ICCandIBC
+        All
     End Enum
 
     Public Enum enChqStationaryType

@@ -6,7 +6,6 @@ Imports VB = Microsoft.VisualBasic
 Imports Microsoft.VisualBasic.Compatibility
 Imports System.Text
 Imports Solroza.Banking.CBS.Enums
-Imports Solroza.Banking.CBS.Enums
 
 Partial Public Class dAccountsTrn
     Inherits DataCommon

@@ -1,6 +1,5 @@
 Imports System.Data.OracleClient
 Imports Solroza.Banking.CBS.Enums
-Imports Solroza.Banking.CBS.Enums
 
 ''' <summary>
 ''' Data access for the main heads of the balance-sheet layout. Each row has a Code, a display

@@ -6,7 +6,6 @@ Imports LanvovexCKBarcode128.VSTLCKBarcode128
 Partial Public Class dBranchDayEnd
     Inherits DataCommon
 
-    Const gModuleName As String = "Solroza.Banking.CBS.CBSData." & TableName
 
     Public Delegate Sub NotifyMessageEventHandler(ByVal pMessage As String)
 

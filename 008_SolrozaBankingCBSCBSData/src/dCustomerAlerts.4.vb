@@ -1,6 +1,5 @@
 Imports System.Text
 Imports Solroza.Banking.CBS.Enums
-Imports Solroza.Banking.CBS.Enums
 Imports Solroza.Banking.CBS.Enums.EnumClass
 
 Partial Public Class dCustomerAlerts
@@ -22,7 +21,7 @@ Public Sub GenerateDocumentExpiryAlerts(ByVal pNode As Integer, ByVal pOpr As In
         Try
             ' Only account types with this alert code configured take part. With none, nothing
             ' runs.
-            objDataTableAcTypeAlertParameters = OpenDataTable("Select * from AcTypeAlertParameters where AlertCode=" & clsEnums.AlertCode.LimitDocumentCheck, "AcTypeAlertParameters", True)
+            objDataTableAcTypeAlertParameters = OpenDataTable("Select * from AcTypeAlertParameters where AlertCode=" & AlertType.LimitDocumentExpiry, "AcTypeAlertParameters", True)
             If objDataTableAcTypeAlertParameters.Rows.Count = 0 Then Exit Sub
             If DBType = DataBaseTypeEnum.MSACCESS Then
                 ' The name carries the time, node and operator so that concurrent runs do not
@@ -33,7 +32,7 @@ Public Sub GenerateDocumentExpiryAlerts(ByVal pNode As Integer, ByVal pOpr As In
             End If
             ' The temporary table supplies the FromDueDate and ToDueDate window per account type,
             ' currency and alert code used in the join.
-            CreateTemporaryTable(tmpTableName, clsEnums.AlertCode.LimitDocumentCheck)
+            CreateTemporaryTable(tmpTableName, AlertType.LimitDocumentExpiry)
             strBBU.Append("SELECT a.CustomerNumber, A.Acno, L.DocRenewalDate, L.LimitNumber, L.Amount, A.CurrencyCode, ")
             If DBType = DataBaseTypeEnum.Oracle Then
                 ' Each subquery takes the first cell row whose CellNo is set and whose ProviderID
@@ -49,7 +48,7 @@ Public Sub GenerateDocumentExpiryAlerts(ByVal pNode As Integer, ByVal pOpr As In
             " aap.AcNo AcNo1,aap.IsLive IsLive1,aap.EmailAlert EmailAlert1," & _
             "apOrg.IsLive IsLive2,apOrg.EmailAlert EmailAlert2 " & _
             " FROM LimitAccount L,Customer cu, Accounts A " & _
-            " Left Outer Join accountalertparameters aap on a.acno=aap.acno and aap.AlertCode=" & clsEnums.AlertCode.LimitDocumentCheck & "," & tmpTableName & " ap,AcTypeAlertParameters apOrg " & _
+            " Left Outer Join accountalertparameters aap on a.acno=aap.acno and aap.AlertCode=" & AlertType.LimitDocumentExpiry & "," & tmpTableName & " ap,AcTypeAlertParameters apOrg " & _
             " WHERE a.customernumber=cu.code and L.AcNo = A.Acno And " & GetIsNullForSQL() & "(A.Status,0) <> 9 and A.Authorised=0 " & _
             " and A.AcType=ap.AcType and a.CurrencyCode=ap.CurrencyCode and ap.AcType=apOrg.AcType and ap.CurrencyCode=apOrg.CurrencyCode and ap.AlertCode=apOrg.AlertCode " & _
             " and " & GetIsNullForSQL() & "(L.Status,0) <> 9 " & _
@@ -100,7 +99,7 @@ Public Sub GenerateDocumentExpiryAlerts(ByVal pNode As Integer, ByVal pOpr As In
                 objnvc.Add("DocRenewalDate", CType(objDataTableTemp.Rows(intCount).Item("DocRenewalDate"), Date).ToString("dd/MMM/yyyy", usCulture))
                 ' Appending "" turns a Nothing result into an empty string, so the blank check
                 ' below works.
-                objDataRow.Item("Message") = GetPushSMSString(AlertCode.LimitDocumentCheck, objnvc, CShort(Val(objDataTableTemp.Rows(intCount).Item("LangCode").ToString))) & ""
+                objDataRow.Item("Message") = GetPushSMSString(AlertType.LimitDocumentExpiry, objnvc, CShort(Val(objDataTableTemp.Rows(intCount).Item("LangCode").ToString))) & ""
                 objnvc.Clear()
                 objnvc = Nothing
                 ' When no template exists for the alert or language, a fixed English text is used.
@@ -194,14 +193,14 @@ NextRecord:
         Try
             ' Only account types with this alert code configured take part. With none, nothing
             ' runs.
-            objDataTableAcTypeAlertParameters = OpenDataTable("Select * from AcTypeAlertParameters where AlertCode=" & clsEnums.AlertCode.SecurityStockDocExpiry, "AcTypeAlertParameters", True)
+            objDataTableAcTypeAlertParameters = OpenDataTable("Select * from AcTypeAlertParameters where AlertCode=" & AlertType.SecurityStockExpiry, "AcTypeAlertParameters", True)
             If objDataTableAcTypeAlertParameters.Rows.Count = 0 Then Exit Sub
             If DBType = DataBaseTypeEnum.MSACCESS Then
                 tmpTableName = "#tmpAP" & Now.ToString("ddMMyyHHmmssff") & pNode & pOpr
             Else
                 tmpTableName = "tmpAP" & Now.ToString("ddMMyyHHmmssff") & pNode & pOpr
             End If
-            CreateTemporaryTable(tmpTableName, clsEnums.AlertCode.SecurityStockDocExpiry)
+            CreateTemporaryTable(tmpTableName, AlertType.SecurityStockExpiry)
             strBBU.Append("SELECT a.CustomerNumber, A.Acno, L.StockRenewalDate, L.LimitNumber, A.CurrencyCode, ")
             If DBType = DataBaseTypeEnum.Oracle Then
                 strBBU.Append(" (Select C.CellNo from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = a.customernumber and " & GetIsNullForSQL() & "(C.CellNo,'0')<>'0' and C.ProviderID>0 and rownum <=1 ) as CellNo," & _
@@ -213,7 +212,7 @@ NextRecord:
             " aap.AcNo AcNo1,aap.IsLive IsLive1,aap.EmailAlert EmailAlert1," & _
             "apOrg.IsLive IsLive2,apOrg.EmailAlert EmailAlert2 " & _
             " FROM LimitAccount L,Customer cu, Accounts A" & _
-            " Left Outer Join accountalertparameters aap on a.acno=aap.acno and aap.AlertCode=" & clsEnums.AlertCode.SecurityStockDocExpiry & "," & tmpTableName & " ap,AcTypeAlertParameters apOrg " & _
+            " Left Outer Join accountalertparameters aap on a.acno=aap.acno and aap.AlertCode=" & AlertType.SecurityStockExpiry & "," & tmpTableName & " ap,AcTypeAlertParameters apOrg " & _
             " WHERE a.customernumber=cu.code and L.AcNo = A.Acno And " & GetIsNullForSQL() & "(A.Status,0) <> 9 and A.Authorised=0 " & _
             " and A.AcType=ap.AcType and a.CurrencyCode=ap.CurrencyCode and ap.AcType=apOrg.AcType and ap.CurrencyCode=apOrg.CurrencyCode and ap.AlertCode=apOrg.AlertCode " & _
             " and " & GetIsNullForSQL() & "(L.Status,0) <> 9 " & _
@@ -252,7 +251,7 @@ NextRecord:
                 objnvc.Add("ShortAcNo", Microsoft.VisualBasic.Right(objDataTableTemp.Rows(intCount).Item("Acno").ToString, 6))
                 objnvc.Add("LimitNo", objDataTableTemp.Rows(intCount).Item("LimitNumber").ToString)
                 objnvc.Add("StockRenewalDate", CType(objDataTableTemp.Rows(intCount).Item("StockRenewalDate"), Date).ToString("dd/MMM/yyyy", usCulture))
-                objDataRow.Item("Message") = GetPushSMSString(AlertCode.SecurityStockDocExpiry, objnvc, CShort(Val(objDataTableTemp.Rows(intCount).Item("LangCode").ToString))) & ""
+                objDataRow.Item("Message") = GetPushSMSString(AlertType.SecurityStockExpiry, objnvc, CShort(Val(objDataTableTemp.Rows(intCount).Item("LangCode").ToString))) & ""
                 objnvc.Clear()
                 objnvc = Nothing
                 If objDataRow.Item("Message").ToString.Trim = "" Then

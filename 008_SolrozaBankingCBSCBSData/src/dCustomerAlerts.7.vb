@@ -21,7 +21,7 @@ Partial Public Class dCustomerAlerts
       ' These type-level rows supply the fallback settings and carry the LastExecutedUpto
       ' watermark written back at the end. With no rows configured for this alert, there is
       ' nothing to do.
-      dtFDAlerts = OpenDataTable("Select * from AcTypeAlertParameters where AlertCode=" & CType(Enums.ALERTCODE.BANK_GUARANTEE_MATURITY_ALERTS, Integer), "AcTypeAlertParameters", True)
+      dtFDAlerts = OpenDataTable("Select * from AcTypeAlertParameters where AlertCode=" & CType(Enums.EnumClass.AlertType.BANK_GUARANTEE_MATURITY_ALERTS, Integer), "AcTypeAlertParameters", True)
       If dtFDAlerts.Rows.Count = 0 Then Exit Sub
       If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
         ' The # prefix makes this a session-local SQL Server temp table, which goes away when
@@ -34,7 +34,7 @@ Partial Public Class dCustomerAlerts
       End If
       ' The temp table supplies the FromDueDate/ToDueDate window per account type and currency
       ' for this alert.
-      CreateTemporaryTable(sTempTableName, Enums.ALERTCODE.BANK_GUARANTEE_MATURITY_ALERTS)
+      CreateTemporaryTable(sTempTableName, Enums.EnumClass.AlertType.BANK_GUARANTEE_MATURITY_ALERTS)
       sAlertAccounts.Append("SELECT a.CustomerNumber, A.Acno, L.ExpiryDate, L.GuaranteeNo, L.Amount, " & _
                     "A.CurrencyCode, ")
       If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
@@ -58,7 +58,7 @@ Partial Public Class dCustomerAlerts
       " aap.AcNo AcNo1,aap.IsLive IsLive1,aap.EmailAlert EmailAlert1,apOrg.IsLive IsLive2,apOrg.EmailAlert EmailAlert2 " & _
       " FROM GuaranteeIssue L,Customer cu, Accounts A Left Outer Join accountalertparameters aap on a.acno=aap.acno" & _
       " and aap.AlertCode=" & _
-      CType(Enums.ALERTCODE.BANK_GUARANTEE_MATURITY_ALERTS, Integer) & "," & sTempTableName & " ap,AcTypeAlertParameters apOrg " & _
+      CType(Enums.EnumClass.AlertType.BANK_GUARANTEE_MATURITY_ALERTS, Integer) & "," & sTempTableName & " ap,AcTypeAlertParameters apOrg " & _
       " WHERE a.customernumber=cu.code and L.AcNo = A.Acno And " & _
       GetIsNullForSQL() & "(A.Status,0) <> 9 and A.Authorised=0 " & _
        " and A.AcType=ap.AcType and a.CurrencyCode=ap.CurrencyCode and ap.AcType=apOrg.AcType" & _
@@ -117,7 +117,7 @@ Partial Public Class dCustomerAlerts
         nvc.Add("ExpiryDate", (CDate(dtCBAlerts.Rows(lngIndex3)("ExpiryDate"))).ToString("dd/MMM/yyyy", usCulture))
 
         ' The template is picked by the customer's highest LangCode; a null LangCode gives 0.
-        drNew("Message") = GetPushSMSString(Enums.ALERTCODE.BANK_GUARANTEE_MATURITY_ALERTS, nvc, CShort(Val(dtCBAlerts.Rows(lngIndex3)("LangCode").ToString))) & _
+        drNew("Message") = GetPushSMSString(Enums.EnumClass.AlertType.BANK_GUARANTEE_MATURITY_ALERTS, nvc, CShort(Val(dtCBAlerts.Rows(lngIndex3)("LangCode").ToString))) & _
              ""
         nvc.Clear()
         nvc = Nothing
@@ -209,7 +209,7 @@ Partial Public Class dCustomerAlerts
     Try
       ' These type-level rows supply the fallback settings and carry the LastExecutedUpto
       ' watermark saved at the end.
-      dtFDAlerts = OpenDataTable("Select * from AcTypeAlertParameters where AlertCode=" & CType(Enums.ALERTCODE.STOCK_STATEMENT_DUE_ALERTS, Integer), "AcTypeAlertParameters", True)
+      dtFDAlerts = OpenDataTable("Select * from AcTypeAlertParameters where AlertCode=" & CType(Enums.EnumClass.AlertType.STOCK_STATEMENT_DUE_ALERTS, Integer), "AcTypeAlertParameters", True)
       If dtFDAlerts.Rows.Count = 0 Then Exit Sub
       If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
         ' The session temp table disappears with the connection closed in Finally; the
@@ -218,7 +218,7 @@ Partial Public Class dCustomerAlerts
       Else
         sTempTableName = "tmpAP" & System.DateTime.Now.ToString("ddMMyyHHmmssff") & pNode & pOpr
       End If
-      CreateTemporaryTable(sTempTableName, Enums.ALERTCODE.STOCK_STATEMENT_DUE_ALERTS)
+      CreateTemporaryTable(sTempTableName, Enums.EnumClass.AlertType.STOCK_STATEMENT_DUE_ALERTS)
       sAlertAccounts.Append("SELECT a.CustomerNumber, A.Acno, S.DueDate, S.LimitNo, " & _
                     "A.CurrencyCode, ")
       If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
@@ -239,7 +239,7 @@ Partial Public Class dCustomerAlerts
       " aap.AcNo AcNo1,aap.IsLive IsLive1,aap.EmailAlert EmailAlert1,apOrg.IsLive IsLive2,apOrg.EmailAlert EmailAlert2 " & _
       " FROM StockTransaction S,Customer cu, Accounts A Left Outer Join accountalertparameters aap on a.acno=aap.acno" & _
       " and aap.AlertCode=" & _
-      CType(Enums.ALERTCODE.STOCK_STATEMENT_DUE_ALERTS, Integer) & "," & sTempTableName & " ap,AcTypeAlertParameters apOrg " & _
+      CType(Enums.EnumClass.AlertType.STOCK_STATEMENT_DUE_ALERTS, Integer) & "," & sTempTableName & " ap,AcTypeAlertParameters apOrg " & _
       " WHERE a.customernumber=cu.code and S.AcNo = A.Acno And " & _
       GetIsNullForSQL() & "(A.Status,0) <> 9 and A.Authorised=0 " & _
        " and A.AcType=ap.AcType and a.CurrencyCode=ap.CurrencyCode and ap.AcType=apOrg.AcType" & _
@@ -292,7 +292,7 @@ Partial Public Class dCustomerAlerts
         nvc.Add("LimitNo", dtCBAlerts.Rows(lngIndex3)("LimitNo").ToString)
         nvc.Add("DueDate", (CDate(dtCBAlerts.Rows(lngIndex3)("DueDate"))).ToString("dd/MMM/yyyy", usCulture))
 
-        drNew("Message") = GetPushSMSString(Enums.ALERTCODE.STOCK_STATEMENT_DUE_ALERTS, nvc, CShort(Val(dtCBAlerts.Rows(lngIndex3)("LangCode").ToString))) & _
+        drNew("Message") = GetPushSMSString(Enums.EnumClass.AlertType.STOCK_STATEMENT_DUE_ALERTS, nvc, CShort(Val(dtCBAlerts.Rows(lngIndex3)("LangCode").ToString))) & _
              ""
         nvc.Clear()
         nvc = Nothing

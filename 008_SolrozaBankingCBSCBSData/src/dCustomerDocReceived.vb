@@ -1,6 +1,5 @@
 Imports System.Web
 Imports Solroza.Banking.CBS.Enums
-Imports Solroza.Banking.CBS.Enums
 
 ''' <summary>
 ''' Documents a customer has handed in. Before a correction, a copy of the rows goes into

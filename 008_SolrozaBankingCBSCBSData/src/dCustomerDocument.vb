@@ -1,7 +1,6 @@
 Imports System.Web
 Imports System.Text.RegularExpressions
 Imports Solroza.Banking.CBS.Enums
-Imports Solroza.Banking.CBS.Enums
 
 ''' <summary>
 ''' Master list of documents required per customer type and country. A status of 9 marks a deleted
