@@ -44,10 +44,10 @@ Public Class dBankMaster : Inherits DataCommon
         Try
             Dim vFields As String
 
-            If intListOpt = myListOptions.ID Then
+            If intListOpt = myListOptions.Code_Only Then
                 vFields = "Code"
 
-            ElseIf intListOpt = myListOptions.IDD Then
+            ElseIf intListOpt = myListOptions.ListCodeAndDescription Then
                 vFields = "Code,BankName"
             Else
                 vFields = "*"
@@ -55,7 +55,7 @@ Public Class dBankMaster : Inherits DataCommon
 
             Dim sSQL As String = "Select " & vFields & " From BankMaster"
 
-            If intListOpt = myListOptions.IDD Then
+            If intListOpt = myListOptions.ListCodeAndDescription Then
                 sSQL = sSQL & " Order By BankName"
             Else
                 sSQL = sSQL & " Order By Code"
@@ -86,7 +86,7 @@ Public Class dBankMaster : Inherits DataCommon
     Public Function GetTellerCashRecAck(ByVal TellerNo As Int32, ByVal vTrnDate As Date, ByVal iBranchId As Integer) As DataTable
         Dim strQuery As String = ""
         Try
-            If DBType = DataBaseTypeEnum.OraClient Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
                 strQuery = "select cast(CT.CashierNumber as varchar(20)) || '-' || U1.Alphacode || ' (' || U1.Name || ')' CashierNumber,cast(CT.ToCashierNo as varchar(20)) || '-' || U2.Alphacode || ' (' || U2.Name || ')' ToCashierNo,"
             Else
                 strQuery = "select cast(CT.CashierNumber as varchar) + '-' + U1.Alphacode+' ('+U1.Name +')' CashierNumber,cast(CT.ToCashierNo as varchar) + '-' + U2.Alphacode+' ('+U2.Name +')' ToCashierNo,"
@@ -103,7 +103,7 @@ Public Class dBankMaster : Inherits DataCommon
     Public Function GetTellertoTellerCashRecAck(ByVal TellerNo As Int32, ByVal vTrnDate As Date, ByVal iBranchId As Integer) As DataTable
         Dim strQuery As String = ""
         Try
-            If DBType = DataBaseTypeEnum.OraClient Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
                 strQuery = "select cast(CT.CashierNumber as varchar(20)) || '-' || U1.Alphacode || ' (' || U1.Name || ')' CashierNumber,cast(CT.ToCashierNo as varchar(20)) || '-' || U2.Alphacode || ' (' || U2.Name || ')' ToCashierNo,"
             Else
                 strQuery = "select cast(CT.CashierNumber as varchar) + '-' + U1.Alphacode+' ('+U1.Name +')' CashierNumber,cast(CT.ToCashierNo as varchar) + '-' + U2.Alphacode+' ('+U2.Name +')' ToCashierNo,"
@@ -126,7 +126,7 @@ Public Class dBankMaster : Inherits DataCommon
                 strFunctionName = Replace(strFunctionName, "'", "''")
                 strClientIp = Replace(strClientIp, "'", "''")
                 strAlphacode = Replace(strAlphacode, "'", "''")
-                If DBType = DataBaseTypeEnum.OraClient Then
+                If DBType = DataBaseTypeEnum.ORACLE Then
                     strInsertQuery = "insert into errorlog values(" & intBranchCode & "," & bytErrorytype & ",'" & strClassName & "','" & strFunctionName & "','" & My.Computer.Name & ":" & strErrDesc & " ','" & strClientIp & "'," & intUsercode & ",'" & strAlphacode & "',sysdate,to_char(sysdate,'DD/MON/yyyy'))"
                 Else
                     strInsertQuery = "insert into errorlog values(" & intBranchCode & "," & bytErrorytype & ",'" & strClassName & "','" & strFunctionName & "','" & My.Computer.Name & ":" & strErrDesc & " ','" & strClientIp & "'," & intUsercode & ",'" & strAlphacode & "',getdate(),convert(char(10),getdate(),101))"
@@ -168,7 +168,7 @@ Public Class dBankMaster : Inherits DataCommon
     Public Function AddIntoBALANCEPHOTOSIGNACCESS(ByVal intBranchCode As Int32, ByVal dblAcno As Double, ByVal intFunctionID As Integer, ByVal intSubFunctionID As Integer, ByVal pWorkingdate As Date, ByVal intUserId As Integer, ByVal pEntryNode As Integer, ByVal pClientIP As String, ByVal pMacAuto As Integer, ByVal pAppServerName As String) As Boolean
         Dim strSQL As New StringBuilder
         Try
-            If DBType = DataBaseTypeEnum.OraClient Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
                 strSQL.Length = 0
                 strSQL.Append("Insert Into BALANCEPHOTOSIGNACCESS(Auto,BranchCode,acno,FunctionID,SubFunctionId,AccessDate,AccessTime,UserID,TerminalID,Status,ClientIP,MacAuto,AppServerName) Values (SEQ_BALANCEPHOTOSIGNACCESS.NextVal," & intBranchCode & "," & dblAcno & "," & intFunctionID & "," & intSubFunctionID & ",'" & GetDateStringForSQL(pWorkingdate) & "',  to_date('" & GetDateStringForSQL(Now, False) & " " & TimeOfDay.ToString("HH:mm:ss") & "', 'DD-MON-YYYY HH24:MI:SS')," & intUserId & "," & pEntryNode & ",0,'" & pClientIP.Replace("'", "''") & "',  " & pMacAuto & ",'" & pAppServerName.Replace("'", "''") & "')")
             Else

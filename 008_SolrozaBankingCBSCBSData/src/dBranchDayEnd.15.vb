@@ -41,10 +41,10 @@ Partial Public Class dBranchDayEnd
             Dim arrParams As SqlClient.SqlParameter()
             If ExecuteByStoredProcedure(StoredProcedureType.VSTL_REPManagementDayEnd) Then
                 ReDim arrParams(2)
-                arrParams(0) = GetDBParameterWithoutCMD("@Date", DbType.Date, pTrnDate, ParameterDirection.Input)
-                arrParams(1) = GetDBParameterWithoutCMD("@CurrencyCode", DbType.String, "USD", ParameterDirection.Input)
+                arrParams(0) = GetDBParameterWithoutCMD("@Date", System.Data.DbType.Date, pTrnDate, ParameterDirection.Input)
+                arrParams(1) = GetDBParameterWithoutCMD("@CurrencyCode", System.Data.DbType.String, "USD", ParameterDirection.Input)
 
-                arrParams(2) = GetDBParameterWithoutCMD("@curRtnTotAdv", DbType.Decimal, curTotAdv, ParameterDirection.Output)
+                arrParams(2) = GetDBParameterWithoutCMD("@curRtnTotAdv", System.Data.DbType.Decimal, curTotAdv, ParameterDirection.Output)
                 Dim dsMngDayEndData As DataSet
                 ' The tables are read by position, so the result sets of
                 ' VSTL_REPManagementDayEnd must keep this order: day end, balance sheet, P&L,

@@ -312,11 +312,11 @@ Partial Public Class dBranchDayEnd
             ElseIf DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 ' In VB, (4) means upper bound 4, so the array holds five parameters.
                 Dim lspPAram(4) As SqlClient.SqlParameter
-                lspPAram(0) = GetDBParameterWithoutCMD("@TemTable", DbType.String, strTableName, ParameterDirection.Input)
-                lspPAram(1) = GetDBParameterWithoutCMD("@TrnDate", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                lspPAram(2) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                lspPAram(3) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                lspPAram(4) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                lspPAram(0) = GetDBParameterWithoutCMD("@TemTable", System.Data.DbType.String, strTableName, ParameterDirection.Input)
+                lspPAram(1) = GetDBParameterWithoutCMD("@TrnDate", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                lspPAram(2) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                lspPAram(3) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                lspPAram(4) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
                 dtCustSignPhoto = OpenDataTableWithStoredProc("VSTL_REPEXCPSignaturesPhotoNotRecevied", lspPAram, False, 0, True)
             End If
 

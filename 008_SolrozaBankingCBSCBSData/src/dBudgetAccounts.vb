@@ -134,7 +134,7 @@ Public Class dBudgetAccounts
                     strSql.Append(" and budgetid in (select budgetid from BudgetAccounts where acno=" & acNo & ") ")
                     currYrApporvedBudget = ExecuteScalar(strSql.ToString, True)
 
-                Case DataBaseTypeEnum.SqlClient
+                Case DataBaseTypeEnum.SQLSERVER
                     strSql.Append(" select isnull((select isnull(CurrYrActualExpense,0) from BudgetDetails  ")
                     strSql.Append(" where branchcode=" & branchCode & " and budgetyear=(select year(yearenddate) from bankparameters)  ")
                     strSql.Append(" and budgetid in (select budgetid from BudgetAccounts where acno=" & acNo & ")),0) ")
@@ -178,7 +178,7 @@ Public Class dBudgetAccounts
                     strSql.Append(" where d.acno = b.acno and b.budgetid=bd.budgetid and d.branchcode = bd.branchcode ")
                     strSql.Append(" group by b.budgetid,d.branchcode) ")
 
-                Case DataBaseTypeEnum.SqlClient
+                Case DataBaseTypeEnum.SQLSERVER
                     ' Only BudgetDetails rows that match a budget and branch with transactions
                     ' change; the others keep their value.
                     strSql.Append(" update BudgetDetails set CurrYrActualExpense=CurrYrActualExpense+a.amount ")

@@ -143,24 +143,24 @@ Public Class dCMSCollectionTrans
             Dim pName As String
 
             pName = "@Status"
-            cmdToExecute.Parameters.Add(GetDBParameter(cmdToExecute, pName, DbType.Int16, lStatus, ParameterDirection.Input))
+            cmdToExecute.Parameters.Add(GetDBParameter(cmdToExecute, pName, System.Data.DbType.Int16, lStatus, ParameterDirection.Input))
 
 
             pName = "@Spr"
-            cmdToExecute.Parameters.Add(GetDBParameter(cmdToExecute, pName, DbType.Int16, pSpr, ParameterDirection.Input))
+            cmdToExecute.Parameters.Add(GetDBParameter(cmdToExecute, pName, System.Data.DbType.Int16, pSpr, ParameterDirection.Input))
 
             pName = "@AuthoNode"
-            cmdToExecute.Parameters.Add(GetDBParameter(cmdToExecute, pName, DbType.Int16, pAuthoNode, ParameterDirection.Input))
+            cmdToExecute.Parameters.Add(GetDBParameter(cmdToExecute, pName, System.Data.DbType.Int16, pAuthoNode, ParameterDirection.Input))
 
 
             pName = "@AuthoTime"
-            cmdToExecute.Parameters.Add(GetDBParameter(cmdToExecute, pName, DbType.DateTime, pAuthoTime, ParameterDirection.Input))
+            cmdToExecute.Parameters.Add(GetDBParameter(cmdToExecute, pName, System.Data.DbType.DateTime, pAuthoTime, ParameterDirection.Input))
 
             pName = "@BatchID"
-            cmdToExecute.Parameters.Add(GetDBParameter(cmdToExecute, pName, DbType.Int32, pBatchID, ParameterDirection.Input))
+            cmdToExecute.Parameters.Add(GetDBParameter(cmdToExecute, pName, System.Data.DbType.Int32, pBatchID, ParameterDirection.Input))
 
             pName = "@TrnType"
-            cmdToExecute.Parameters.Add(GetDBParameter(cmdToExecute, pName, DbType.Int16, pTrnType, ParameterDirection.Input))
+            cmdToExecute.Parameters.Add(GetDBParameter(cmdToExecute, pName, System.Data.DbType.Int16, pTrnType, ParameterDirection.Input))
 
             ExecuteCommand(cmdToExecute, False)
             ' This runs after the transaction rows are updated. On pass and on reject alike,
@@ -317,7 +317,7 @@ Public Class dCMSCollectionTrans
             sNames(i) = "@Occ" & i
         Next
         Dim cmdToExecute As Common.DbCommand = GetDataCommand(String.Format(sSqlFormat, String.Join(",", sNames)))
-        cmdToExecute.Parameters.Add(GetDBParameter(cmdToExecute, "@UserId", DbType.Int32, pUserId, ParameterDirection.Input))
+        cmdToExecute.Parameters.Add(GetDBParameter(cmdToExecute, "@UserId", System.Data.DbType.Int32, pUserId, ParameterDirection.Input))
         For i = 0 To sItems.Length - 1
             Dim sValue As String = sItems(i).Trim()
             ' Quotes are stripped only when both ends have one and the length is at least 2,
@@ -325,7 +325,7 @@ Public Class dCMSCollectionTrans
             If sValue.Length >= 2 AndAlso sValue.StartsWith("'") AndAlso sValue.EndsWith("'") Then
                 sValue = sValue.Substring(1, sValue.Length - 2).Replace("''", "'")
             End If
-            cmdToExecute.Parameters.Add(GetDBParameter(cmdToExecute, sNames(i), DbType.String, sValue, ParameterDirection.Input))
+            cmdToExecute.Parameters.Add(GetDBParameter(cmdToExecute, sNames(i), System.Data.DbType.String, sValue, ParameterDirection.Input))
         Next
         Return cmdToExecute
     End Function

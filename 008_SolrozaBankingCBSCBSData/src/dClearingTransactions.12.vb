@@ -307,12 +307,12 @@ Partial Public Class dClearingTransactions
             ' Oracle parameter names carry no "@" prefix and SQL Server names need it. Each
             ' branch also builds its return parameter with its own provider type.
             If DBType = DataBaseTypeEnum.Oracle Then
-                cmdClearing.Parameters.Add(GetDBParameter(cmdClearing, "BranchCode", DbType.Int32, iBranchId, ParameterDirection.Input))
-                cmdClearing.Parameters.Add(GetDBParameter(cmdClearing, "TrnDate", DbType.DateTime, dTrnDate, ParameterDirection.Input))
+                cmdClearing.Parameters.Add(GetDBParameter(cmdClearing, "BranchCode", System.Data.DbType.Int32, iBranchId, ParameterDirection.Input))
+                cmdClearing.Parameters.Add(GetDBParameter(cmdClearing, "TrnDate", System.Data.DbType.DateTime, dTrnDate, ParameterDirection.Input))
                 Dim firstParam As OracleParameter
                 firstParam = New OracleParameter
                 firstParam.ParameterName = "ReturnValue"
-                firstParam.DbType = DbType.Int32
+                firstParam.DbType = System.Data.DbType.Int32
                 ' The next number comes back as the procedure's return value, not as a result
                 ' set.
                 firstParam.Direction = ParameterDirection.ReturnValue
@@ -323,8 +323,8 @@ Partial Public Class dClearingTransactions
                 ' throw, and LANVOVEXError wraps that error.
                 iNextClgAuto = CInt(firstParam.Value)
             Else
-                cmdClearing.Parameters.Add(GetDBParameter(cmdClearing, "@BranchCode", DbType.Int32, iBranchId, ParameterDirection.Input))
-                cmdClearing.Parameters.Add(GetDBParameter(cmdClearing, "@TrnDate", DbType.DateTime, dTrnDate, ParameterDirection.Input))
+                cmdClearing.Parameters.Add(GetDBParameter(cmdClearing, "@BranchCode", System.Data.DbType.Int32, iBranchId, ParameterDirection.Input))
+                cmdClearing.Parameters.Add(GetDBParameter(cmdClearing, "@TrnDate", System.Data.DbType.DateTime, dTrnDate, ParameterDirection.Input))
                 Dim sqlReturnParam As SqlParameter
                 sqlReturnParam = New SqlParameter
                 sqlReturnParam.ParameterName = "@ReturnValue"

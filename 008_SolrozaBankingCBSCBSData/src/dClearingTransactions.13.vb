@@ -341,16 +341,4 @@ Partial Public Class dClearingTransactions
 
     End Function
 
-    ''' <summary>
-    ''' "2, 3" gives "2,3". A part that is not an integer throws a FormatException.
-    ''' </summary>
-    Private Shared Function ToIntegerList(ByVal value As String) As String
-        Dim parts As String() = value.Split(","c)
-        For i As Integer = 0 To parts.Length - 1
-            parts(i) = Integer.Parse(parts(i).Trim(), System.Globalization.NumberStyles.Integer, _
-                                     System.Globalization.CultureInfo.InvariantCulture).ToString(System.Globalization.CultureInfo.InvariantCulture)
-        Next
-        Return String.Join(",", parts)
-    End Function
-
 End Class

@@ -283,19 +283,6 @@ Partial Public Class dClearingTransactions
 
     End Function
 
-    ''' <summary>
-    ''' Each comma-separated item is trimmed, stripped of single quotes, parsed as a Long and
-    ''' written back in invariant form, so only integer text goes into the IN (...) lists. For
-    ''' example, " '12', 7" becomes "12,7". A non-numeric or empty item throws a FormatException.
-    ''' </summary>
-    Private Function ToNumberList(ByVal pList As String) As String
-        Dim parts() As String = CStr(pList).Split(","c)
-        For i As Integer = 0 To parts.Length - 1
-            parts(i) = Long.Parse(parts(i).Trim().Trim("'"c).Trim(), Globalization.CultureInfo.InvariantCulture).ToString(Globalization.CultureInfo.InvariantCulture)
-        Next
-        Return String.Join(",", parts)
-    End Function
-
 #End Region
 
 End Class

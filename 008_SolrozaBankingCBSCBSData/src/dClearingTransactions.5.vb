@@ -15,7 +15,7 @@ Partial Public Class dClearingTransactions
 
 #Region "Methods"
 
-    Public Function GetStart_EndAutoNoForLot(ByVal intClgTp As Integer, ByVal lgBranchId As Integer, ByVal vrTrnDate, ByVal TopRecNo As Integer, ByVal lgStAfterRecNo As Integer, Optional ByVal blnIsClearingThroughServiceBranch As Boolean = False) As System.Data.DataTable
+    Public Function GetStart_EndAutoNoForLot(ByVal intClgTp As Integer, ByVal lgBranchId As Integer, ByVal vrTrnDate As Object, ByVal TopRecNo As Integer, ByVal lgStAfterRecNo As Integer, Optional ByVal blnIsClearingThroughServiceBranch As Boolean = False) As System.Data.DataTable
         Dim sSQL As String
         Try
 
@@ -132,7 +132,7 @@ Partial Public Class dClearingTransactions
         End Try
     End Function
 
-    Public Function GetLotWiseSummaryForServiceBr(ByVal lgBranchId As Integer, ByVal iFrClgTp As Short, ByVal iToClgTp As Short, ByVal vrLotDate) As System.Data.DataTable
+    Public Function GetLotWiseSummaryForServiceBr(ByVal lgBranchId As Integer, ByVal iFrClgTp As Short, ByVal iToClgTp As Short, ByVal vrLotDate As Object) As System.Data.DataTable
         Dim sSQL As String
         Dim rstTmp As System.Data.DataTable
         Try
@@ -148,7 +148,7 @@ Partial Public Class dClearingTransactions
         End Try
     End Function
 
-    Public Function BuildRcdSetForBankWiseSummary(ByVal vrLotDate, ByVal intClgTp As Short, ByVal lgLoginServiceBr As Integer, ByVal blnInclZeroBk As Boolean, Optional ByVal FLotNo As Integer = Nothing, Optional ByVal TLotNo As Integer = Nothing) As DataTable
+    Public Function BuildRcdSetForBankWiseSummary(ByVal vrLotDate As Object, ByVal intClgTp As Short, ByVal lgLoginServiceBr As Integer, ByVal blnInclZeroBk As Boolean, Optional ByVal FLotNo As Integer = Nothing, Optional ByVal TLotNo As Integer = Nothing) As DataTable
 
         Dim oBranchMaster As New dBranchMaster, sSQL As String, rstTmp As DataTable, iBranchCityCode As Short
 

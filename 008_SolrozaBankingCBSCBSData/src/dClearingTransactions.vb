@@ -431,24 +431,4 @@ Partial Public Class dClearingTransactions
         End Try
     End Function
 
-    ''' <summary>
-    ''' Turns a comma-separated list of record numbers into a clean list for an SQL "In (...)". Each
-    ''' item is trimmed and must parse as a Long, or ArgumentException is thrown. For example "12,
-    ''' 15" gives "12,15" and "12,x" throws. An empty or blank list also throws, because its single
-    ''' empty item does not parse, so no query is built with an empty "In ()".
-    ''' </summary>
-    Private Function GetAutoNoList(ByVal vrAutoNos As Object) As String
-        Dim sbList As New StringBuilder
-        Dim lgAuto As Long
-        For Each sItem As String In CStr(vrAutoNos).Split(","c)
-            If Not Long.TryParse(Trim(sItem), lgAuto) Then
-                Throw New ArgumentException("Invalid record number list.")
-            End If
-            If sbList.Length > 0 Then sbList.Append(",")
-            ' Rebuilds each number with invariant culture, so only the parsed digits and sign
-            ' reach the SQL text, never the caller's original characters.
-            sbList.Append(lgAuto.ToString(System.Globalization.CultureInfo.InvariantCulture))
-        Next
-        Return sbList.ToString
-    End Function
 End Class
