@@ -841,6 +841,10 @@ Public Class EnumClass
         NomineesBank
         SYNOROBank
         ZALLETOKar
+        TalleVex
+        FennoMex
+        CyvaZa
+        CydeNex
     End Enum
 
     Public Enum BankNatureEnum
@@ -1079,6 +1083,9 @@ Public Class EnumClass
         FENMELIO
         [Private]
         RBI_CBS
+        IslamicBank
+        TortezaCentralCoOpBank
+        JuspayPayGate
     End Enum
 
     Public Enum BankNatureLDB
@@ -1269,6 +1276,8 @@ Public Class EnumClass
         TrustCC
         CorporateHouseCC
         HighNetworthIndCC
+        S_GODOWN
+        INVENTORY
     End Enum
 
     Public Enum BCPOStatusEnum
@@ -1526,6 +1535,48 @@ Public Class EnumClass
     Public Enum ButtonMode
         btnFind
         btnAdd
+    End Enum
+
+    ' Enums that 008 callers (files c, da..dc, issue 7) use and no file held.
+    Public Enum CollTrnStatus
+        Postive
+    End Enum
+
+    Public Enum CollTrnType
+        Cash
+        Clearing
+        Transfer
+        OCC
+    End Enum
+
+    Public Enum CustomerCategory
+        General
+        Staff
+        SeniorCitizen
+        All
+        WithOutStaffandSC
+    End Enum
+
+    Public Enum enProductIntegration
+        IBS
+    End Enum
+
+    Public Enum Priority
+        Low
+    End Enum
+
+    Public Enum TranType
+        CrVoucher
+        DrVoucher
+        DrBCVoucher
+        DepositTrn
+        TransferTrn
+        ValidTrn
+        TransferFromCashier
+    End Enum
+
+    Public Enum UserDeptWiseAutho
+        UsedFor
     End Enum
 
     Public Enum CardProdStatusEnum
@@ -4308,6 +4359,7 @@ Public Class EnumClass
         rTrialBalSummaryWithOutOpening
         rTrialBalanceNepalWithOutOpening
         rTrialBalWithOutOpening
+        UnClaimedDepositForRBI
     End Enum
 
     Public Enum ReportId
@@ -4364,6 +4416,11 @@ Public Class EnumClass
         PeldavoLoanStatementReport
         FDLedgerForPeldavo
         GLPLTransReport
+        ALMFDRATEAMOUNTHOA
+        ALMFDRATEAMOUNTSCH4
+        RPTMNGNDTRAN
+        iCBS_MngDayEnd4GrandTotal
+        rptBranchWiseSplDep
     End Enum
 
     Public Enum ReportOption
@@ -6009,6 +6066,11 @@ Public Class EnumClass
         ATM
         CardTrn
         CI
+        AuthKey
+        Bill
+        CashIn
+        Clearing
+        Transfer
     End Enum
 
     Public Enum VoucherTakingModule
@@ -6847,6 +6909,10 @@ Public Class EnumClass
         PtrCommCash
         TellerClosingCashTfr
         VchType_ContraCash
+        TransactionRestrictedForNPAManualBatch
+        Cheque
+        ClgOutward_Outwd
+        iVT_ReleaseVoucher
     End Enum
 
     Public Enum WanConnectionEnum

@@ -559,7 +559,7 @@ Partial Public Class dALM
             Dim rptDef As CrystalDecisions.CrystalReports.Engine.ReportDefinition
 
             If intIndividual = 1 Then
-                If clsCallReport.GetReport(ReportFileName.ALMFDRATEAMOUNTHOA, RptFileTypeEnum.rptHOA, True) Then
+                If clsCallReport.GetReport(ReportId.ALMFDRATEAMOUNTHOA, RptFileTypeEnum.rptHOA, True) Then
                     clsCallReport.m_Report.Database.Tables(0).SetDataSource(adoTemp1)
 
                     rptDef = clsCallReport.m_Report.ReportDefinition
@@ -585,7 +585,7 @@ Partial Public Class dALM
                     Exit Function
                 End If
             Else
-                If clsCallReport.GetReport(ReportFileName.ALMFDRATEAMOUNTSCH4, RptFileTypeEnum.rptHOA, True) Then
+                If clsCallReport.GetReport(ReportId.ALMFDRATEAMOUNTSCH4, RptFileTypeEnum.rptHOA, True) Then
                     clsCallReport.m_Report.Database.Tables(0).SetDataSource(adoTemp1)
                 Else
                     blndata = False

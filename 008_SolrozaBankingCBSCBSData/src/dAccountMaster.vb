@@ -485,7 +485,7 @@ Public Class dAccountMaster
             ' sum below. That covers the daily, snapshot-selection and monthly Trn queries,
             ' because strsql is appended to each filter.
             If getBankNature() = BankNatureEnum.DRANOTRA_KOOTA_URBAN_COP_BANK_KENGERI Then
-                strsql = " and VoucherType<>" & CashVoucherCodes.TransactionRestrictedForNPAManualBatch
+                strsql = " and VoucherType<>" & VoucherTypesEnum.TransactionRestrictedForNPAManualBatch
             End If
             ' Turnovers are rebuilt only for accounts with an authorised, status 0 transaction of
             ' type below 26 today. They are first zeroed, then reloaded from the day snapshot,
@@ -1103,7 +1103,7 @@ Public Class dAccountMaster
                     & " DepositMaster DM " _
                     & " Where A.Customernumber = C.Code " _
                     & " And ( M.TrnDate = DM.RenewalDate Or M.TrnDate = DM.DateOfDeposit Or M.TrnDate = DM.DepositDate) And M.AcNo = DM.AcNo And M.DepositNumber = DM.DepositNumber " _
-                    & " And A.BaseType = " & AccountBaseType.Deposit_bt _
+                    & " And A.BaseType = " & AccountBaseTypeEnum.Deposit _
                     & " And (" & GetIsNullForSQL() & "(DM.Status,0) <> 9  Or (" & GetIsNullForSQL() & "(DM.Status,0) = 9 And DM.ClosingDate > '" _
                     & GetDateStringForSQL(sDate) & "')) " _
                     & " And M.CrDr < 4 And M.Type < 21 " _

@@ -80,7 +80,7 @@ Public Class dAccountFreez : Inherits DataCommon
             Dim sBegin As String
             ' Locker accounts only change Locker and LockerAccount status (7 frozen, 1
             ' active); FreezingAmount and history are not touched.
-            If pBaseType <> 0 And pBaseType = Accounts.BaseTypeENum.LockerAccount Then
+            If pBaseType <> 0 And pBaseType = BaseTypeEnum.Locker Then
                 If pForUnFreeze Then
                     sBegin = "Begin Update Locker set status = 1  where acno=" & pAcNo & "; Update LockerAccount set Freezing=" & 0 & ",status = 1   where acno=" & pAcNo & "; end; "
                     ExecuteQuery(sBegin, True, 180)

@@ -45,7 +45,7 @@ Public Class dAlerts
     ''' as -1, and SendPromoSchemeMessage relies on GetRecord(0) for a table with the Alerts columns
     ''' to add new rows to.
     ''' </summary>
-    Public Function GetRecord(ByVal iAuto As Integer, Optional ByRef sQuery As String = Nothing, Optional ByVal dt As DataTable = Nothing) As DataTable
+    Public Function GetRecord(Optional ByVal iAuto As Integer = 0, Optional ByRef sQuery As String = Nothing, Optional ByVal dt As DataTable = Nothing) As DataTable
         Dim SqlStr As String
 
         Try

@@ -41,7 +41,7 @@ Partial Public Class dBranchDayEnd : Inherits DataCommon
     ''' <summary>
     ''' To get Total Number of DD and BC instruments not yet printed.
     ''' </summary>
-    Public Function GetTotalNosDDBCInstrNotPrinted(ByVal pBranchId As Integer, ByVal pTrnDate As Date, ByVal pBranchSel As BankSelectionEnum, ByRef rtnlgDDNos As Integer, ByRef rtnlgBCNos As Integer) As Boolean
+    Public Function GetTotalNosDDBCInstrNotPrinted(ByVal pBranchId As Integer, ByVal pTrnDate As Date, ByVal pBranchSel As dTrnRemitDetails.BankSelectionEnum, ByRef rtnlgDDNos As Integer, ByRef rtnlgBCNos As Integer) As Boolean
         Try
             Dim odTrnRemitDetails As New dTrnRemitDetails
             ' Both counts come back through the ByRef arguments, using the OwnBranch selection.

@@ -79,7 +79,7 @@ Partial Public Class dBranchDayEnd
                 GetMgrDayRpt = Nothing
                 GoTo exit_Renamed
             End If
-            If B.GetReport(rptID.RPTMNGNDTRAN, RptFileTypeEnum.RPT, True) = True Then
+            If B.GetReport(ReportId.RPTMNGNDTRAN, RptFileTypeEnum.RPT, True) = True Then
                 B.m_Report.Database.Tables(0).SetDataSource(dTmp)
                 RptTitle = "Manager Day End Report As On " & pTrnDate
             End If

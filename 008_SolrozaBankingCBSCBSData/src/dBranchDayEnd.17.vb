@@ -64,7 +64,7 @@ Partial Public Class dBranchDayEnd
 
             dt2 = OpenDataTable(cSqlStr2, "", True)
 
-            If aReport.GetReport(ReportListEnum.iCBS_MngDayEnd4GrandTotal, EnumClass.RptFileTypeEnum.RPT_FILE, True) Then
+            If aReport.GetReport(ReportId.iCBS_MngDayEnd4GrandTotal, EnumClass.RptFileTypeEnum.RPT_FILE, True) Then
                 With aReport.m_Report.ReportDefinition
                     ' The same dt feeds both the main report and the MngDayEnd5GrBalance
                     ' subreport.

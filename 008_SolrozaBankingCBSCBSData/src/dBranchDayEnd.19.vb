@@ -544,7 +544,7 @@ Partial Public Class dBranchDayEnd
             ' tDataSet feeds the main report's first table. The header objects are looked up by
             ' name in PageHeaderArea1, so renaming any of them in the report file makes these
             ' lines throw.
-            If cls.GetReport(reportIDs.rptBranchWiseSplDep, RptFileTypeEnum.CustomizedServerReports, True) Then
+            If cls.GetReport(ReportId.rptBranchWiseSplDep, RptFileTypeEnum.CustomizedServerReports, True) Then
                 With cls.m_Report.ReportDefinition
                     cls.m_Report.Database.Tables(0).SetDataSource(tDataSet)
 

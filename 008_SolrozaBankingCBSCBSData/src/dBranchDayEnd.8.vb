@@ -172,7 +172,7 @@ Partial Public Class dBranchDayEnd
                 Case 3
                     strTrnType = " and (T.isborrowertype=1 or d.AcType=T.borroweractype)"
                 Case 4
-                    strTrnType = " and D.VoucherTakenFrom = " & eVoucherTakenFrom.AuthKey
+                    strTrnType = " and D.VoucherTakenFrom = " & VoucherTakenFromEnum.AuthKey
 
             End Select
 
@@ -242,7 +242,7 @@ Partial Public Class dBranchDayEnd
                                 "Where d.amount<>0 and d.AcType  between " & mFromType & "  and " & mTotype & "  and d.Status=0 " & _
                                 "and ((t.basetype<6 and d.type between 1 and 25) or (t.basetype=6 and d.type between 1 and 26))" & _
                                 " and d.authorised=1 " & strCondition & strCrDrCondition & " d.TrnDate = '" & _
-           pDate.ToString(SQLDATEFORMAT(False), usCulture) & "' and (d.vouchertype <> " & eVoucherType.Cheque & " or (d.crdr > 3 and d.vouchertype = " & eVoucherType.Cheque & ")) " & strGenVch & strTrnType
+           pDate.ToString(SQLDATEFORMAT(False), usCulture) & "' and (d.vouchertype <> " & VoucherTypesEnum.Cheque & " or (d.crdr > 3 and d.vouchertype = " & VoucherTypesEnum.Cheque & ")) " & strGenVch & strTrnType
 
                 ' Credit cheque vouchers on deposit account types, which the main select leaves
                 ' out, come back here. They are summed per branch, agent, particulars and currency
@@ -261,7 +261,7 @@ Partial Public Class dBranchDayEnd
                       "select max(t.auto) as Auto, d.branchcode, d.agent,t.Particulars, sum(t.amount) as Amount, count(*) as tvch, t.CurrencyCode from " & _
                       mTable & " t, depositmaster d where t.branchcode = d.branchcode and t.acno = d.acno " & _
                       "and t.depositnumber = d.depositnumber and t.Status = 0 And t.Authorised = 1 And t.Type < 26 And " & _
-                      "t.CrDr < 4 and t.vouchertype = " & eVoucherType.Cheque & strCondition
+                      "t.CrDr < 4 and t.vouchertype = " & VoucherTypesEnum.Cheque & strCondition
                     ' CashCrdr never reaches this point, so the else only sees CrdrBoth, whose
                     ' condition is a bare "and".
                     If pCrDr = eSupplimentryOpt.CompensationCrdr Then
@@ -323,7 +323,7 @@ Partial Public Class dBranchDayEnd
                 If blnSiti = True Then
                     strSQL = strSQL & strCondition & strCrDrCondition & " d.TrnDate = '" & pDate.ToString(SQLDATEFORMAT(False), usCulture) & "' " & strGenVch & strTrnType & " "
                 Else
-                    strSQL = strSQL & strCondition & strCrDrCondition & " d.TrnDate = '" & pDate.ToString(SQLDATEFORMAT(False), usCulture) & "' and (d.vouchertype <> " & eVoucherType.Cheque & " or (d.crdr > 3 and d.vouchertype = " & eVoucherType.Cheque & ")) " & strGenVch & strTrnType & " "
+                    strSQL = strSQL & strCondition & strCrDrCondition & " d.TrnDate = '" & pDate.ToString(SQLDATEFORMAT(False), usCulture) & "' and (d.vouchertype <> " & VoucherTypesEnum.Cheque & " or (d.crdr > 3 and d.vouchertype = " & VoucherTypesEnum.Cheque & ")) " & strGenVch & strTrnType & " "
                 End If
 
                 If (pCrDr = eSupplimentryOpt.CrdrBoth Or pCrDr = eSupplimentryOpt.CompensationCrdr) And blnSiti = False Then
@@ -338,7 +338,7 @@ Partial Public Class dBranchDayEnd
                       "select max(t.auto) as Auto, d.branchcode, d.agent,t.Particulars, sum(t.amount) as Amount, count(*) as tvch, t.CurrencyCode from " & _
                                         tmpTableName & " t, depositmaster d where t.branchcode = d.branchcode and t.acno = d.acno " & _
                                         "and t.depositnumber = d.depositnumber and t.Status = 0 And t.Authorised = 1 And t.Type < 26 And " & _
-                                        "t.CrDr < 4 and t.vouchertype = " & eVoucherType.Cheque & strCondition
+                                        "t.CrDr < 4 and t.vouchertype = " & VoucherTypesEnum.Cheque & strCondition
                     If pCrDr = eSupplimentryOpt.CompensationCrdr Then
                         strSQL = strSQL & " and t.crdr between 1 and 3 and "
                     Else

@@ -165,7 +165,7 @@ Public Class dCMSCollectionTrans
             ExecuteCommand(cmdToExecute, False)
             ' This runs after the transaction rows are updated. On pass and on reject alike,
             ' it sets the batch's status column for this type to CollTrnStatus.Postive.
-            Return CBool(UpdateStatusForBatch(pBatchID, pTrnType, CInt(iCBSEnums.CollTrnStatus.Postive)))
+            Return CBool(UpdateStatusForBatch(pBatchID, pTrnType, CInt(EnumClass.CollTrnStatus.Postive)))
 
         Catch ex As Exception
             Throw LANVOVEXError(ex, "PassRejectBatch", gModuleName, True)
@@ -216,13 +216,13 @@ Public Class dCMSCollectionTrans
         Try
             Dim sFieldName As String
             Select Case pTrnType
-                Case iCBSEnums.CollTrnType.Cash
+                Case EnumClass.CollTrnType.Cash
                     sFieldName = "CashStatus"
-                Case iCBSEnums.CollTrnType.Clearing
+                Case EnumClass.CollTrnType.Clearing
                     sFieldName = "ClgStatus"
-                Case iCBSEnums.CollTrnType.Transfer
+                Case EnumClass.CollTrnType.Transfer
                     sFieldName = "TrfStatus"
-                Case iCBSEnums.CollTrnType.OCC
+                Case EnumClass.CollTrnType.OCC
                     sFieldName = "OCCStatus"
                 Case Else
                     sFieldName = ""

@@ -90,7 +90,7 @@ Public Class dCMSPickupPointMst
             ' Expects the branch to exist. With no branch row, Rows(0) throws and the error is
             ' rethrown through LANVOVEXError.
             If Not IsDBNull(rsBnk.Rows(0).Item("UserDeptWiseAutho")) Then
-                If rsBnk.Rows(0).Item("UserDeptWiseAutho") = iCBSEnums.UserDeptWiseAutho.UsedFor Then
+                If rsBnk.Rows(0).Item("UserDeptWiseAutho") = EnumClass.UserDeptWiseAutho.UsedFor Then
                     dUsers = ExecuteScalar("select " & GetIsNullForSQL() & "(userdeptcode,0) from users where code=" & pSpr, True)
                     If dUsers > 0 Then
                         AlphaCode = " and u.userdeptcode=" & dUsers & " "

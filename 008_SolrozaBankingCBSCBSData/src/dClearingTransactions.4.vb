@@ -142,10 +142,10 @@ Partial Public Class dClearingTransactions
                 If intClgTp = 6 Then
                     sb.Append("select c.trndate,NVL(sum(c.amount),0) as totamt, max(c2.Auto) AS strecno, max(l2.Auto  ) AS endrecno, count(*) as totalchqs from clearingtransactions c  , " _
                                & " ((select  c1.auto,c1.trndate from clearingtransactions c1 where NVL(c1.Status,0) = 0 And c1.Authorised = 1 and c1.branchcode=" & lgBranchId & _
-                               " and c1.locktrn=0 and c1.vouchertakenfrom=" & TransactionType.Returned_At_Clearing & " and c1.vouchertype=" & VoucherType.ClgOutward_Outwd & " and c1.clgtype=" & intClgTp & _
+                               " and c1.locktrn=0 and c1.vouchertakenfrom=" & TransactionType.Returned_At_Clearing & " and c1.vouchertype=" & VoucherTypesEnum.ClgOutward_Outwd & " and c1.clgtype=" & intClgTp & _
                                "  and c1.lotno=0 and c1.lotdate is null and c1.returnindicator = 1  and ROWNUM<2 order by c1.auto)    ) c2 , " _
                                & "(" & "(select  c2.auto,c2.trndate from clearingtransactions c2  where NVL(c2.Status,0) = 0 And c2.Authorised = 1 and c2.branchcode=" & lgBranchId & _
-                               " and c2.locktrn=0 and c2.vouchertakenfrom=" & TransactionType.Returned_At_Clearing & " and c2.vouchertype=" & VoucherType.ClgOutward_Outwd & " and c2.clgtype=" & intClgTp & _
+                               " and c2.locktrn=0 and c2.vouchertakenfrom=" & TransactionType.Returned_At_Clearing & " and c2.vouchertype=" & VoucherTypesEnum.ClgOutward_Outwd & " and c2.clgtype=" & intClgTp & _
                                "  and c2.lotno=0  and c2.lotdate is null and c2.returnindicator = 1  and ROWNUM<2 ")
                     If lgEndAuto > 0 Then
                         sb.Append(" and c2.auto<=" & lgEndAuto)
@@ -154,7 +154,7 @@ Partial Public Class dClearingTransactions
                                & " where (c.TrnDate = c2.TrnDate(+)) and (c.TrnDate = l2.TrnDate(+)) and c.clgtype =" & intClgTp & " And c.Authorised = 1 And c.locktrn = 0 " _
                                                                         & " and NVL(c.status,0)=0 and c.branchcode=" & lgBranchId _
                                                                         & " and c.returnindicator = 1 and c.vouchertakenfrom=" & TransactionType.Returned_At_Clearing _
-                                                                        & " and c.vouchertype=" & VoucherType.ClgOutward_Outwd _
+                                                                        & " and c.vouchertype=" & VoucherTypesEnum.ClgOutward_Outwd _
                                                                         & " and c.lotno=0 and c.lotdate is null")
 
 
@@ -191,7 +191,7 @@ Partial Public Class dClearingTransactions
 
                     End If
                     sb.Append(" and c1.locktrn=0 and c1.vouchertakenfrom=" & TransactionType.Returned_At_Clearing _
-                                       & " and c1.vouchertype=" & VoucherType.ClgOutward_Outwd _
+                                       & " and c1.vouchertype=" & VoucherTypesEnum.ClgOutward_Outwd _
                                        & " and c1.clgtype=" & intClgTp _
                                        & " and c1.trndate=c.trndate and c1.lotno=0 and c1.lotdate is null and c1.returnindicator = 1 order by auto),")
 
@@ -204,7 +204,7 @@ Partial Public Class dClearingTransactions
 
                     End If
                     sb.Append(" and c2.locktrn=0 and c2.vouchertakenfrom=" & TransactionType.Returned_At_Clearing _
-                                     & " and c2.vouchertype=" & VoucherType.ClgOutward_Outwd _
+                                     & " and c2.vouchertype=" & VoucherTypesEnum.ClgOutward_Outwd _
                                      & " and c2.clgtype=" & intClgTp _
                                      & " and c2.trndate=c.trndate and c2.lotno=0  and c2.lotdate is null and c2.returnindicator = 1")
                     If lgEndAuto > 0 Then
@@ -222,7 +222,7 @@ Partial Public Class dClearingTransactions
                     End If
 
                     sb.Append("  and returnindicator = 1 and vouchertakenfrom=" & TransactionType.Returned_At_Clearing _
-                                     & " and vouchertype=" & VoucherType.ClgOutward_Outwd _
+                                     & " and vouchertype=" & VoucherTypesEnum.ClgOutward_Outwd _
                                      & " and lotno=0 and lotdate is null")
                     sb.Append(" group by trndate")
                 Else 'Order returns like an Outward
@@ -267,7 +267,7 @@ Partial Public Class dClearingTransactions
                          & "branchcode=" & lgBranchId & " and clgtype=" & intClgType & " and trndate='" & Me.GetDateStringForSQL(vrTrnDate, False) & "'"
             If intClgType = 6 Then
                 strSql = strSql & " and returnindicator=1 and vouchertakenfrom=" & TransactionType.Returned_At_Clearing _
-                                 & " and vouchertype=" & VoucherType.ClgOutward_Outwd
+                                 & " and vouchertype=" & VoucherTypesEnum.ClgOutward_Outwd
             Else
                 strSql = strSql & " and (returnindicator=0 or returnindicator is null)"
             End If

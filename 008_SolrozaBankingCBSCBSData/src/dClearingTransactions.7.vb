@@ -289,7 +289,7 @@ Partial Public Class dClearingTransactions
                   " From ClearingTransactions c,accounttype t" &
                   " Where c.actype=t.code and  " & GetIsNullForSQL() & "(Status,0)=2" &
                    " And Authorised=1 And (LockTrn=0 Or LockTrn Is Null) And (CreditMultiIndicator=0 Or CreditMultiIndicator Is Null)" &
-                   " And LotNo>0 And VoucherType=" & CType(iProcessingVoucherType.iVT_ReleaseVoucher, Short) &
+                   " And LotNo>0 And VoucherType=" & CType(VoucherTypesEnum.iVT_ReleaseVoucher, Short) &
                    " And  BranchCode=" & BranchID &
                    " And TrnDate='" & GetDateStringForSQL(CDate(vrClgDate), False) & "'" & mSQL
             GetRsForLoanReleaseMarking = OpenDataTable(pSQL, TableName, True)

@@ -51,7 +51,7 @@ Partial Public Class dClearingTransactions
             End If
             ' Differs from the other fetches only in VoucherTakenFrom, here entries taken from
             ' clearing.
-            sSql = dbHelper.GetSelectQuery(TableName) & " Where " & GetIsNullForSQL() & "(Status,0)=2 And Authorised=1 And (LockTrn=0 Or LockTrn Is Null) And (CreditMultiIndicator=0 Or CreditMultiIndicator Is Null) And LotNo>0 And VoucherTakenFrom=" & TransferClearing.Clearing & " And " & " BranchCode=" & BranchID & " And TrnDate='" & GetDateStringForSQL(vrClgDate, False) & "'" & strFilter
+            sSql = dbHelper.GetSelectQuery(TableName) & " Where " & GetIsNullForSQL() & "(Status,0)=2 And Authorised=1 And (LockTrn=0 Or LockTrn Is Null) And (CreditMultiIndicator=0 Or CreditMultiIndicator Is Null) And LotNo>0 And VoucherTakenFrom=" & VoucherTakenFromEnum.Clearing & " And " & " BranchCode=" & BranchID & " And TrnDate='" & GetDateStringForSQL(vrClgDate, False) & "'" & strFilter
 
             Return OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
@@ -70,7 +70,7 @@ Partial Public Class dClearingTransactions
                 If Trim(vrAutoNos & "") <> "" Then strFilter = strFilter & " And Auto In (" & GetAutoNoInList(vrAutoNos) & ")"
             End If
             ' Outward receipts are the entries taken from transfer or cash-in.
-            sSql = dbHelper.GetSelectQuery(TableName) & " Where " & GetIsNullForSQL() & "(Status,0)=2 And Authorised=1 And (LockTrn=0 Or LockTrn Is Null) And (CreditMultiIndicator=0 Or CreditMultiIndicator Is Null) And LotNo>0 And VoucherTakenFrom in (" & TransferClearing.Transfer & "," & TransferClearing.CashIn & ") And " & " BranchCode=" & BranchID & " And TrnDate='" & GetDateStringForSQL(vrClgDate, False) & "'" & strFilter
+            sSql = dbHelper.GetSelectQuery(TableName) & " Where " & GetIsNullForSQL() & "(Status,0)=2 And Authorised=1 And (LockTrn=0 Or LockTrn Is Null) And (CreditMultiIndicator=0 Or CreditMultiIndicator Is Null) And LotNo>0 And VoucherTakenFrom in (" & VoucherTakenFromEnum.Transfer & "," & VoucherTakenFromEnum.CashIn & ") And " & " BranchCode=" & BranchID & " And TrnDate='" & GetDateStringForSQL(vrClgDate, False) & "'" & strFilter
 
             Return OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
@@ -89,7 +89,7 @@ Partial Public Class dClearingTransactions
                 If Trim(vrAutoNos & "") <> "" Then strFilter = strFilter & " And Auto In (" & GetAutoNoInList(vrAutoNos) & ")"
             End If
             ' Inward bills are the entries taken from bills.
-            sSql = dbHelper.GetSelectQuery(TableName) & " Where " & GetIsNullForSQL() & "(Status,0)=2 And Authorised=1 And (LockTrn=0 Or LockTrn Is Null) And (CreditMultiIndicator=0 Or CreditMultiIndicator Is Null) And LotNo>0 And VoucherTakenFrom=" & TransferClearing.Bill & " And " & " BranchCode=" & BranchID & " And TrnDate='" & GetDateStringForSQL(vrClgDate, False) & "'" & strFilter
+            sSql = dbHelper.GetSelectQuery(TableName) & " Where " & GetIsNullForSQL() & "(Status,0)=2 And Authorised=1 And (LockTrn=0 Or LockTrn Is Null) And (CreditMultiIndicator=0 Or CreditMultiIndicator Is Null) And LotNo>0 And VoucherTakenFrom=" & VoucherTakenFromEnum.Bill & " And " & " BranchCode=" & BranchID & " And TrnDate='" & GetDateStringForSQL(vrClgDate, False) & "'" & strFilter
 
             Return OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
@@ -115,7 +115,7 @@ Partial Public Class dClearingTransactions
             End If
             ' The count uses exactly the filter of the subquery below, so an update runs only when
             ' the subquery can return rows.
-            sSql = "Select Count(*) From ClearingTransactions Where " & GetIsNullForSQL() & "(Status,0)=2 And Authorised=1 And (LockTrn=0 Or LockTrn Is Null) And (CreditMultiIndicator=0 Or CreditMultiIndicator Is Null) And LotNo>0 And VoucherType=" & EnumClgVoucherType.Utility & " And " & " BranchCode=" & BranchID & " And TrnDate='" & GetDateStringForSQL(vrClgDate, False) & "'" & strFilter
+            sSql = "Select Count(*) From ClearingTransactions Where " & GetIsNullForSQL() & "(Status,0)=2 And Authorised=1 And (LockTrn=0 Or LockTrn Is Null) And (CreditMultiIndicator=0 Or CreditMultiIndicator Is Null) And LotNo>0 And VoucherType=" & VoucherTypesEnum.Utility & " And " & " BranchCode=" & BranchID & " And TrnDate='" & GetDateStringForSQL(vrClgDate, False) & "'" & strFilter
             dt = OpenDataTable(sSql, TableName, True)
             If IsNothing(dt) Then Exit Try
             ' Count(*) always yields exactly one row, so Rows(0) exists.
@@ -127,7 +127,7 @@ Partial Public Class dClearingTransactions
             sSql = ""
             ' The filter matches clearing rows on their own Auto, but the value returned is
             ' ValueAuto. ValueAuto is what is compared with TrnUtility.Auto.
-            strAuto = "Select ValueAuto As GAuto From ClearingTransactions Where " & GetIsNullForSQL() & "(Status,0)=2 And Authorised=1 And (LockTrn=0 Or LockTrn Is Null) And (CreditMultiIndicator=0 Or CreditMultiIndicator Is Null) And LotNo>0 And VoucherType=" & EnumClgVoucherType.Utility & " And " & " BranchCode=" & BranchID & " And TrnDate='" & GetDateStringForSQL(vrClgDate, False) & "'" & strFilter
+            strAuto = "Select ValueAuto As GAuto From ClearingTransactions Where " & GetIsNullForSQL() & "(Status,0)=2 And Authorised=1 And (LockTrn=0 Or LockTrn Is Null) And (CreditMultiIndicator=0 Or CreditMultiIndicator Is Null) And LotNo>0 And VoucherType=" & VoucherTypesEnum.Utility & " And " & " BranchCode=" & BranchID & " And TrnDate='" & GetDateStringForSQL(vrClgDate, False) & "'" & strFilter
 
             If IsNothing(vrAutoNos) = False Then
                 ' A non-null but blank vrAutoNos falls to the per-database forms below, the same
@@ -181,7 +181,7 @@ Partial Public Class dClearingTransactions
             If IsNothing(vrAutoNos) = False Then
                 If Trim(vrAutoNos & "") <> "" Then strFilter = strFilter & " And Auto In (" & GetAutoNoInList(vrAutoNos) & ")"
             End If
-            sSql = "Select Count(*) From ClearingTransactions Where " & GetIsNullForSQL() & "(Status,0)=2 And Authorised=1 And (LockTrn=0 Or LockTrn Is Null) And (CreditMultiIndicator=0 Or CreditMultiIndicator Is Null) And LotNo>0 And VoucherType=" & EnumClgVoucherType.Government & " And " & " BranchCode=" & BranchID & " And TrnDate='" & GetDateStringForSQL(vrClgDate, False) & "'" & strFilter
+            sSql = "Select Count(*) From ClearingTransactions Where " & GetIsNullForSQL() & "(Status,0)=2 And Authorised=1 And (LockTrn=0 Or LockTrn Is Null) And (CreditMultiIndicator=0 Or CreditMultiIndicator Is Null) And LotNo>0 And VoucherType=" & VoucherTypesEnum.Government & " And " & " BranchCode=" & BranchID & " And TrnDate='" & GetDateStringForSQL(vrClgDate, False) & "'" & strFilter
             dt = OpenDataTable(sSql, TableName, True)
             If IsNothing(dt) Then Exit Try
             If IsDBNull(dt.Rows(0).Item(0)) Then Exit Try
@@ -190,7 +190,7 @@ Partial Public Class dClearingTransactions
             If dt.Rows(0).Item(0) = 0 Then Exit Try
 
             sSql = ""
-            strAuto = "Select ValueAuto As GAuto From ClearingTransactions Where " & GetIsNullForSQL() & "(Status,0)=2 And Authorised=1 And (LockTrn=0 Or LockTrn Is Null) And (CreditMultiIndicator=0 Or CreditMultiIndicator Is Null) And LotNo>0 And VoucherType=" & EnumClgVoucherType.Government & " And " & " BranchCode=" & BranchID & " And TrnDate='" & GetDateStringForSQL(vrClgDate, False) & "'" & strFilter
+            strAuto = "Select ValueAuto As GAuto From ClearingTransactions Where " & GetIsNullForSQL() & "(Status,0)=2 And Authorised=1 And (LockTrn=0 Or LockTrn Is Null) And (CreditMultiIndicator=0 Or CreditMultiIndicator Is Null) And LotNo>0 And VoucherType=" & VoucherTypesEnum.Government & " And " & " BranchCode=" & BranchID & " And TrnDate='" & GetDateStringForSQL(vrClgDate, False) & "'" & strFilter
 
             If IsNothing(vrAutoNos) = False Then
                 If Trim(vrAutoNos & "") <> "" Then

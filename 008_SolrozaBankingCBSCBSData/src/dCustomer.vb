@@ -273,6 +273,16 @@ Public Class dCustomer
             Throw LANVOVEXError(Ex, "SetPassword", gModuleName, True)
         End Try
     End Function
+    ''' <summary>
+    ''' Saves the changed Customer rows of dt.
+    ''' </summary>
+    Public Function InsertUpdateRecord(ByRef dt As DataTable) As Boolean
+        Try
+            Return UpdateDataTable(dt)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
+        End Try
+    End Function
 #Region "Unused Functions"
 
     Public Function GetRecordByShortName(ByVal strShortName As String) As DataTable
@@ -665,7 +675,7 @@ Public Class dCustomer
     Public Function GetCustType() As DataTable
         Try
             Dim lSQL As String
-            lSQL = Me.dbHelper.GetSelectQuery("customertypecontrol")
+            lSQL = dbHelper.GetSelectQuery("customertypecontrol")
             Return Me.OpenDataTable(lSQL, Me.TableName, True)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetCustType", gModuleName, True)
@@ -718,7 +728,7 @@ Public Class dCustomer
                 iAcBaseType = Me.ExecuteScalar("select top 1 basetype from accounts where customernumber=" & CustomerCode, True)
             End If
             Select Case iAcBaseType
-                Case Enums.ACCOUNTTYPE.S_GODOWN, Enums.ACCOUNTTYPE.INVENTORY
+                Case Enums.EnumClass.BaseTypeEnum.S_GODOWN, Enums.EnumClass.BaseTypeEnum.INVENTORY
                     strSQL = String.Format("UPDATE AccountMaster SET NPACode={0},NPADate={1},InterestIndDr={3} WHERE AcNo IN(SELECT AcNo FROM Accounts WHERE CustomerNumber={2})", NPACode, strNPADate, CustomerCode, interestIndDr)
                 Case Else
                     strSQL = String.Format("UPDATE AccountMaster SET NPACode={0},NPADate={1} WHERE AcNo IN(SELECT AcNo FROM Accounts WHERE CustomerNumber={2})", NPACode, strNPADate, CustomerCode)
@@ -931,7 +941,7 @@ Public Class dCustomer
 
             ' Only the encrypted form is stored. pNewPIN is taken as given, with no length or
             ' digit check here.
-            strPin = objGenFuncs.Encrypt3Des(strPin, Solroza.General.clsFunctions.eSoftware.CoreBanking)
+            strPin = objGenFuncs.Encrypt3Des(strPin, Solroza.General.clsFunctions.eSoftware.swCBS)
             Me.ExecuteQuery("UPDATE Customer SET RATPassword='" & strPin & "' WHERE Code = " & pCustId, True, 180)
             ' The comparison is between the stored text and the new encrypted text; when they are
             ' equal no history row is written.
@@ -1035,7 +1045,7 @@ Public Class dCustomer
             Dim pCurrDate As Date = Me.getBankWorkingDate
             ' 1=2 loads only the columns; history rows are added in memory and saved once at the
             ' end.
-            dtRetireAc = Me.OpenDataTable(Me.dbHelper.GetSelectQuery("EmployeeRetireHistory") & " where 1=2", "EmployeeRetireHistory", True)
+            dtRetireAc = Me.OpenDataTable(dbHelper.GetSelectQuery("EmployeeRetireHistory") & " where 1=2", "EmployeeRetireHistory", True)
             For Each dr As DataRow In dtCust.Rows
                 drowAc = dtRetireAc.NewRow
                 drowAc("EmpId") = dr("EmpId")
@@ -1431,8 +1441,8 @@ Public Class dCustomer
             If System.Configuration.ConfigurationManager.AppSettings("ENCRYPTED") & "" = "1" Then
                 Dim objOldfunctions As New Solroza.General.clsFunctions
                 Dim strOldCustNo, strNewCustNo As String
-                strOldCustNo = objOldfunctions.Encrypt3Des(mappedCustNo.PadLeft(9, "0"), Solroza.General.clsFunctions.eSoftware.CoreBanking)
-                strNewCustNo = objOldfunctions.Encrypt3Des(CStr(mainCustNo).PadLeft(9, "0"), Solroza.General.clsFunctions.eSoftware.CoreBanking)
+                strOldCustNo = objOldfunctions.Encrypt3Des(mappedCustNo.PadLeft(9, "0"), Solroza.General.clsFunctions.eSoftware.swCBS)
+                strNewCustNo = objOldfunctions.Encrypt3Des(CStr(mainCustNo).PadLeft(9, "0"), Solroza.General.clsFunctions.eSoftware.swCBS)
                 sQuery.Append("Update CustUpdateMapping Set Status=1 where OldCustNo = '" & (strOldCustNo) & "' and NewCustNo='" & strNewCustNo & "' ")
             Else
                 sQuery.Append("Update CustUpdateMapping Set Status=1 where OldCustNo " & sAcMapped & " and NewCustNo=" & mainCustNo)

@@ -178,7 +178,7 @@ Partial Public Class dCustomerAlerts : Inherits DataCommon
                             "on cu.code=cuap.custid and cuap.AlertCode=" & Enums.EnumClass.AlertType.ATM_Welcome_Message & ", " & _
                             "CustTypeAlertParameters cpOrg  " & _
                           "WHERE " & _
-                               GetIsNullForSQL() & "(Cu.Status,0) <> " & CustStatus.Delete & " and Cu.Authorised=0  and " & GetIsNullForSQL() & "(cu.Death,0)=0 " & _
+                               GetIsNullForSQL() & "(Cu.Status,0) <> " & IsCustActive.Deleted & " and Cu.Authorised=0  and " & GetIsNullForSQL() & "(cu.Death,0)=0 " & _
                            " and Cu.Code=" & pCustNo & _
                            " and cu.basetype=cpOrg.CustomerBaseType" &
                             " and cu.Customertype=cpOrg.CustomerType" &
@@ -288,7 +288,7 @@ Partial Public Class dCustomerAlerts : Inherits DataCommon
                          "cu.Title, cu.Name,cu.EmailID  " & _
                           "From Customer Cu " & _
                           "WHERE " & _
-                               GetIsNullForSQL() & "(Cu.Status,0) <> " & CustStatus.Delete & " and Cu.Authorised=0  and " & GetIsNullForSQL() & "(cu.Death,0)=0 " & _
+                               GetIsNullForSQL() & "(Cu.Status,0) <> " & IsCustActive.Deleted & " and Cu.Authorised=0  and " & GetIsNullForSQL() & "(cu.Death,0)=0 " & _
                            " and Cu.Code=" & pCustNo)
 
             dtCustMst = OpenDataTable(sqlst.ToString, "", True)
@@ -394,7 +394,7 @@ Partial Public Class dCustomerAlerts : Inherits DataCommon
                 ' A Reason of "-Balance Short In Account" keeps that text for commercial banks and
                 ' becomes "Fund Insufficient." otherwise. Neither branch applies the 20-character
                 ' cut.
-                If mBankNature = BankNature.Commercial AndAlso pValue.GetKey(i).ToUpper = "Reason".ToUpper AndAlso (CStr(pValue.Get(i) & "").Trim.ToUpper = "-Balance Short In Account".ToUpper) Then
+                If mBankNature = BankNatureEnum.Commercial AndAlso pValue.GetKey(i).ToUpper = "Reason".ToUpper AndAlso (CStr(pValue.Get(i) & "").Trim.ToUpper = "-Balance Short In Account".ToUpper) Then
                     bMessage = System.Text.RegularExpressions.Regex.Replace(bMessage, "~" & pValue.GetKey(i) & "~", pValue.Get(i).Trim, System.Text.RegularExpressions.RegexOptions.IgnoreCase Or System.Text.RegularExpressions.RegexOptions.Multiline).Trim
                 ElseIf pValue.GetKey(i).ToUpper = "Reason".ToUpper AndAlso (CStr(pValue.Get(i) & "").Trim.ToUpper = "-Balance Short In Account".ToUpper) Then
                     bMessage = System.Text.RegularExpressions.Regex.Replace(bMessage, "~" & pValue.GetKey(i) & "~", "Fund Insufficient.", System.Text.RegularExpressions.RegexOptions.IgnoreCase Or System.Text.RegularExpressions.RegexOptions.Multiline).Trim

@@ -109,7 +109,7 @@ Partial Public Class dCustomerAlerts
 
                    ' This forces email on before the address check, so a missing address still
                    ' clears it.
-                   If mBankNature = BankNatureType.IslamicBank Then
+                   If mBankNature = BankNatureEnum.IslamicBank Then
                        dtCustomers.Rows(XJ)("EmailAllowed") = 1
                        dtCustomers.rows(xj)("EmailAlert1") = 1
                    End If
@@ -253,7 +253,7 @@ Partial Public Class dCustomerAlerts
                If dtAccDetails.Rows(0).IsNull("AcNo1") = True Then dtAccDetails.Rows(0)("EmailAlert1") = dtAccDetails.Rows(0)("EmailAlert2")
                ' Exit Sub still runs the Finally block, so the tables are released.
                If Val(dtAccDetails.Rows(0)("isLive1").ToString) = 0 Then Exit Sub
-               If mBankNature = BankNatureType.IslamicBank Then
+               If mBankNature = BankNatureEnum.IslamicBank Then
                    dtAccDetails.Rows(0)("EmailAllowed") = 1
                    dtAccDetails.rows(0)("EmailAlert1") = 1
                End If

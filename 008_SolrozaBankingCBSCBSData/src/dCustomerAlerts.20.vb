@@ -60,7 +60,7 @@ Partial Public Class dCustomerAlerts
                 " and D.DepositAmount > " & GetIsNullForSQL() & "(apOrg.MinBalance,0)")
             ' For this bank nature the customer channel flags are not filtered here because email
             ' is forced on in the loop.
-            If Not mBankNature = BankNatures.TortezaCentralCoOpBank Then sql.Append(" and (cu.WAPAllowed=1 or cu.EmailAllowed=1) ")
+            If Not mBankNature = BankNatureEnum.TortezaCentralCoOpBank Then sql.Append(" and (cu.WAPAllowed=1 or cu.EmailAllowed=1) ")
             dtMessagesToBeGeneratedSource = OpenDataTable(sql.ToString, "", True)
             If dtMessagesToBeGeneratedSource.Rows.Count = 0 Then Exit Sub
             objAlerts = New dAlerts(New dBankParameters().IsMobileServerEnable)
@@ -76,7 +76,7 @@ Partial Public Class dCustomerAlerts
                 If Val(dtMessagesToBeGeneratedSource.Rows(i)("isLive1").ToString) = 0 Then Continue For
                 ' Email is forced on before the EmailID check below, so a customer without a
                 ' usable address still gets no e-mail.
-                If mBankNature = BankNatures.TortezaCentralCoOpBank Then
+                If mBankNature = BankNatureEnum.TortezaCentralCoOpBank Then
                     dtMessagesToBeGeneratedSource.Rows(i)("EmailAllowed") = 1
                     dtMessagesToBeGeneratedSource.Rows(i)("EmailAlert1") = 1
                 End If
@@ -204,7 +204,7 @@ Partial Public Class dCustomerAlerts
                 " WHERE a.customernumber=cu.code and d.AcNo = A.Acno And " & GetIsNullForSQL() & "(A.Status,0) <> 9  And " & GetIsNullForSQL() & "(D.Status,0) <> 9 " & _
                 " and A.AcType=apOrg.AcType and a.CurrencyCode=apOrg.CurrencyCode and apOrg.AlertCode=" & AlertType.MonthlyBalance & " and (apOrg.LastExecutedUpto is null or '" & GetDateStringForSQL(dWorkingDate.AddMonths(-1), False) & "' > apOrg.LastExecutedUpto) " & _
                 " and D.DepositAmount > " & GetIsNullForSQL() & "(apOrg.MinBalance,0)")
-            If Not mBankNature = BankNatures.TortezaCentralCoOpBank Then sql.Append(" and (cu.WAPAllowed=1 or cu.EmailAllowed=1) ")
+            If Not mBankNature = BankNatureEnum.TortezaCentralCoOpBank Then sql.Append(" and (cu.WAPAllowed=1 or cu.EmailAllowed=1) ")
             dtMessagesToBeGeneratedSource = OpenDataTable(sql.ToString, "", True)
             If dtMessagesToBeGeneratedSource.Rows.Count = 0 Then Exit Sub
             objAlerts = New dAlerts(New dBankParameters().IsMobileServerEnable)
@@ -214,7 +214,7 @@ Partial Public Class dCustomerAlerts
                 If dtMessagesToBeGeneratedSource.Rows(i).IsNull("AcNo1") Then dtMessagesToBeGeneratedSource.Rows(i)("IsLive1") = dtMessagesToBeGeneratedSource.Rows(i)("IsLive2")
                 If dtMessagesToBeGeneratedSource.Rows(i).IsNull("AcNo1") Then dtMessagesToBeGeneratedSource.Rows(i)("EmailAlert1") = dtMessagesToBeGeneratedSource.Rows(i)("EmailAlert2")
                 If Val(dtMessagesToBeGeneratedSource.Rows(i)("isLive1").ToString) = 0 Then Continue For
-                If mBankNature = BankNatures.TortezaCentralCoOpBank Then
+                If mBankNature = BankNatureEnum.TortezaCentralCoOpBank Then
                     dtMessagesToBeGeneratedSource.Rows(i)("EmailAllowed") = 1
                     dtMessagesToBeGeneratedSource.Rows(i)("EmailAlert1") = 1
                 End If

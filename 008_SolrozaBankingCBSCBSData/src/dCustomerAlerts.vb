@@ -165,7 +165,7 @@ Partial Public Class dCustomerAlerts
                 End If
                 dtAlerts.Rows.Add(dr)
 
-                drAlerts = dtAcTypeParam.Select("AcType=" & get_gAccountType(dt.Rows(i).Item("AcNo")) & " and CurrencyCode='" & dt.Rows(i).Item("CurrencyCode") & "' ")
+                drAlerts = dtAcTypeParam.Select("AcType=" & gAccountType(dt.Rows(i).Item("AcNo")) & " and CurrencyCode='" & dt.Rows(i).Item("CurrencyCode") & "' ")
                 ' Stores this window's end date as the covered-up-to mark for the account type and
                 ' currency. It is saved only if at least one alert is queued, so a run that queues
                 ' nothing leaves the mark unchanged.
@@ -343,7 +343,7 @@ Partial Public Class dCustomerAlerts
                 End If
                 dtAlerts.Rows.Add(dr)
 
-                drAlerts = dtAcTypeParam.Select("AcType=" & get_gAccountType(dt.Rows(i).Item("AcNo")) & " and CurrencyCode='" & dt.Rows(i).Item("CurrencyCode") & "' ")
+                drAlerts = dtAcTypeParam.Select("AcType=" & gAccountType(dt.Rows(i).Item("AcNo")) & " and CurrencyCode='" & dt.Rows(i).Item("CurrencyCode") & "' ")
                 ' Records the window end as covered for this type and currency. It is saved only
                 ' if some alert was queued.
                 drAlerts(0).Item("LastExecutedUpto") = dt.Rows(i).Item("ToDueDate")
