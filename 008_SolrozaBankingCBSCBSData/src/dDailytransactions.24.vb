@@ -20,7 +20,6 @@ Partial Public Class dDailytransactions
     'Const defination
 #Region "Constants Declaration"
 
-    Protected Const g_modName As String = "Solroza.Banking.CBS.CBSData." + "dDailytransactions"
 
     '*** Name of Table ***
 

@@ -178,114 +178,114 @@ Partial Public Class dDailytransactions
                     cmSP.CommandType = CommandType.StoredProcedure
                     cmSP.CommandText = "vstlProc_DailyTransInsert"
 
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@pCheckSum", DbType.String, cstKeyGenID, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@pCheckSum", System.Data.DbType.String, cstKeyGenID, ParameterDirection.Input))
                     ' This output carries the new record number back, and its starting value is
                     ' the 0 held in lAutoId.
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@Auto", DbType.Int32, lAutoId, ParameterDirection.Output))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@TrnDate", DbType.DateTime, .dlyTrnDate, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@Auto", System.Data.DbType.Int32, lAutoId, ParameterDirection.Output))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@TrnDate", System.Data.DbType.DateTime, .dlyTrnDate, ParameterDirection.Input))
                     ' Declared Int16, so branch codes must lie within -32768 to 32767.
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@BranchCode", DbType.Int16, .dlyBranchCode, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@Acno", DbType.Int64, .dlyAcno, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@DepositNumber", DbType.Int16, .dlyDepositNumber, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@Status", DbType.Int16, .dlyStatus, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@Type", DbType.Int16, .dlyTrnType, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@CrDr", DbType.Int16, .dlyCrDr, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@Amount", DbType.Decimal, .dlyTrnAmount, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@WorkingBalance", DbType.Int16, 0, ParameterDirection.Input)) 'client banances are not maintained
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@Particulars", DbType.String, .dlyParticulars, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@AcType", DbType.Int16, get_gAccountType(.dlyAcno), ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@LedgerNumber", DbType.Int16, 0, ParameterDirection.Input)) 'client ledger balances (dlyLedgerNumber) are not maintained
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@BranchCode", System.Data.DbType.Int16, .dlyBranchCode, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@Acno", System.Data.DbType.Int64, .dlyAcno, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@DepositNumber", System.Data.DbType.Int16, .dlyDepositNumber, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@Status", System.Data.DbType.Int16, .dlyStatus, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@Type", System.Data.DbType.Int16, .dlyTrnType, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@CrDr", System.Data.DbType.Int16, .dlyCrDr, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@Amount", System.Data.DbType.Decimal, .dlyTrnAmount, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@WorkingBalance", System.Data.DbType.Int16, 0, ParameterDirection.Input)) 'client banances are not maintained
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@Particulars", System.Data.DbType.String, .dlyParticulars, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@AcType", System.Data.DbType.Int16, get_gAccountType(.dlyAcno), ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@LedgerNumber", System.Data.DbType.Int16, 0, ParameterDirection.Input)) 'client ledger balances (dlyLedgerNumber) are not maintained
                     ' A cheque number of 0 means no cheque and is stored as NULL.
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@ChequeNumber", DbType.Int32, IIf(.dlyChequeNo = 0, DBNull.Value, .dlyChequeNo), ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@ChequeAlpha", DbType.String, "", ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@ChequeDate", DbType.DateTime, .dlyChequeDate, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@PassingIndicator", DbType.Int16, System.DBNull.Value, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@LoanAdjIndicator", DbType.Int16, System.DBNull.Value, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@FriTransIndicator", DbType.Int16, System.DBNull.Value, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@VoucherNumber", DbType.Int32, System.DBNull.Value, ParameterDirection.Input)) 'no voucher printing for client transactions
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@VoucherTakenFrom", DbType.Int16, .dlyVoucherTakenFrom, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@VoucherType", DbType.Int16, .dlyVoucherType, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@ScrollID", DbType.Int32, .dlyScrollID, ParameterDirection.InputOutput))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@ChequeNumber", System.Data.DbType.Int32, IIf(.dlyChequeNo = 0, DBNull.Value, .dlyChequeNo), ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@ChequeAlpha", System.Data.DbType.String, "", ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@ChequeDate", System.Data.DbType.DateTime, .dlyChequeDate, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@PassingIndicator", System.Data.DbType.Int16, System.DBNull.Value, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@LoanAdjIndicator", System.Data.DbType.Int16, System.DBNull.Value, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@FriTransIndicator", System.Data.DbType.Int16, System.DBNull.Value, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@VoucherNumber", System.Data.DbType.Int32, System.DBNull.Value, ParameterDirection.Input)) 'no voucher printing for client transactions
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@VoucherTakenFrom", System.Data.DbType.Int16, .dlyVoucherTakenFrom, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@VoucherType", System.Data.DbType.Int16, .dlyVoucherType, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@ScrollID", System.Data.DbType.Int32, .dlyScrollID, ParameterDirection.InputOutput))
                     ' TokenID is trimmed before sending.
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@TokenID", DbType.String, Trim(.TokenID & ""), ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@TDBatchNumber", DbType.Int32, .dlyTDBatchNo, ParameterDirection.InputOutput))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@CashierAuto", DbType.Int32, 0, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@CashierOption", DbType.Int16, 0, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@AdviceFlag", DbType.Int16, 0, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@DenominationFlag", DbType.Int16, 1, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@SystemGenerated", DbType.Int16, .dlySystemGenerated, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@CorrectionInd", DbType.Int16, DBNull.Value, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@CorrectionTime", DbType.DateTime, DBNull.Value, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@CorrectionOperator", DbType.Int32, DBNull.Value, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@CorrectionAuthoriser", DbType.Int32, DBNull.Value, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@CorrectionNode", DbType.Int16, DBNull.Value, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@ValueDate", DbType.DateTime, .dlyValueDate, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@PrintedInPassBook", DbType.Int16, 0, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@EntryTime", DbType.DateTime, DateAndTime.Now, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@EntryNode", DbType.Int16, .EntryNode, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@AuthorisationTime", DbType.DateTime, DateAndTime.Now, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@AuthorisationNode", DbType.Int16, .dlyAuthoNode, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@Operator", DbType.Int32, .dlyOperator, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@Supervisor", DbType.Int32, .dlySupervisor, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@Authorised", DbType.Int16, .dlyAuthorised, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@ChannelID", DbType.Int16, System.DBNull.Value, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@ChannelSubID", DbType.Int16, System.DBNull.Value, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@TokenID", System.Data.DbType.String, Trim(.TokenID & ""), ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@TDBatchNumber", System.Data.DbType.Int32, .dlyTDBatchNo, ParameterDirection.InputOutput))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@CashierAuto", System.Data.DbType.Int32, 0, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@CashierOption", System.Data.DbType.Int16, 0, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@AdviceFlag", System.Data.DbType.Int16, 0, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@DenominationFlag", System.Data.DbType.Int16, 1, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@SystemGenerated", System.Data.DbType.Int16, .dlySystemGenerated, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@CorrectionInd", System.Data.DbType.Int16, DBNull.Value, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@CorrectionTime", System.Data.DbType.DateTime, DBNull.Value, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@CorrectionOperator", System.Data.DbType.Int32, DBNull.Value, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@CorrectionAuthoriser", System.Data.DbType.Int32, DBNull.Value, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@CorrectionNode", System.Data.DbType.Int16, DBNull.Value, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@ValueDate", System.Data.DbType.DateTime, .dlyValueDate, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@PrintedInPassBook", System.Data.DbType.Int16, 0, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@EntryTime", System.Data.DbType.DateTime, DateAndTime.Now, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@EntryNode", System.Data.DbType.Int16, .EntryNode, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@AuthorisationTime", System.Data.DbType.DateTime, DateAndTime.Now, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@AuthorisationNode", System.Data.DbType.Int16, .dlyAuthoNode, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@Operator", System.Data.DbType.Int32, .dlyOperator, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@Supervisor", System.Data.DbType.Int32, .dlySupervisor, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@Authorised", System.Data.DbType.Int16, .dlyAuthorised, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@ChannelID", System.Data.DbType.Int16, System.DBNull.Value, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@ChannelSubID", System.Data.DbType.Int16, System.DBNull.Value, ParameterDirection.Input))
 
                     ' Same switch as the Oracle branch, but when the key is unset this branch
                     ' sends DBNull instead of 0.
                     If Val(System.Configuration.ConfigurationManager.AppSettings("stopalert") & "") = 1 Then
-                        cmSP.Parameters.Add(GetDBParameter(cmSP, "@PrintAdvice", DbType.Int16, 2, ParameterDirection.Input))
+                        cmSP.Parameters.Add(GetDBParameter(cmSP, "@PrintAdvice", System.Data.DbType.Int16, 2, ParameterDirection.Input))
                     Else
-                        cmSP.Parameters.Add(GetDBParameter(cmSP, "@PrintAdvice", DbType.Int16, System.DBNull.Value, ParameterDirection.Input))
+                        cmSP.Parameters.Add(GetDBParameter(cmSP, "@PrintAdvice", System.Data.DbType.Int16, System.DBNull.Value, ParameterDirection.Input))
                     End If
 
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@PrintVoucher", DbType.Int16, System.DBNull.Value, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@PrintReceipt", DbType.Int16, 0, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@PrintImmediate", DbType.Int16, 0, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@PrintVoucher", System.Data.DbType.Int16, System.DBNull.Value, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@PrintReceipt", System.Data.DbType.Int16, 0, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@PrintImmediate", System.Data.DbType.Int16, 0, ParameterDirection.Input))
 
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@TransactionCode", DbType.Int32, .dlyTransactionCode, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@RejectCode", DbType.Int16, DBNull.Value, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@ActualCharge", DbType.Decimal, .dlyActualChg, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@OffLineInd", DbType.Int16, 0, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@FundsTrf", DbType.Int16, .dlyFundsTrf, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@DeleteFlag", DbType.Int16, System.DBNull.Value, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@CurrencyCode", DbType.String, .dlyCurrencyCode, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@CurrencyRate", DbType.Decimal, .dlyCurrencyRate, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@CurrencyAmount", DbType.Decimal, .dlyCurrencyAmt, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@TransactionCode", System.Data.DbType.Int32, .dlyTransactionCode, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@RejectCode", System.Data.DbType.Int16, DBNull.Value, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@ActualCharge", System.Data.DbType.Decimal, .dlyActualChg, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@OffLineInd", System.Data.DbType.Int16, 0, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@FundsTrf", System.Data.DbType.Int16, .dlyFundsTrf, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@DeleteFlag", System.Data.DbType.Int16, System.DBNull.Value, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@CurrencyCode", System.Data.DbType.String, .dlyCurrencyCode, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@CurrencyRate", System.Data.DbType.Decimal, .dlyCurrencyRate, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@CurrencyAmount", System.Data.DbType.Decimal, .dlyCurrencyAmt, ParameterDirection.Input))
 
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@TrnProcessType", DbType.Int16, .dlyTrnProcessType, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@Commission", DbType.Decimal, .dlyCommission, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@TrnProcessType", System.Data.DbType.Int16, .dlyTrnProcessType, ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@Commission", System.Data.DbType.Decimal, .dlyCommission, ParameterDirection.Input))
                     ' An empty field is stored as NULL. In VB a Nothing string also equals "", so
                     ' it becomes NULL too.
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@SubTrfCode", DbType.String, IIf(.dlySubTrfCode = "", DBNull.Value, .dlySubTrfCode), ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@RemmiterName", DbType.String, IIf(.dlyRemmiterName = "", DBNull.Value, .dlyRemmiterName), ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@Beneficiary", DbType.String, IIf(.dlyBeneficiary = "", DBNull.Value, .dlyBeneficiary), ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@SubTrfCode", System.Data.DbType.String, IIf(.dlySubTrfCode = "", DBNull.Value, .dlySubTrfCode), ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@RemmiterName", System.Data.DbType.String, IIf(.dlyRemmiterName = "", DBNull.Value, .dlyRemmiterName), ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@Beneficiary", System.Data.DbType.String, IIf(.dlyBeneficiary = "", DBNull.Value, .dlyBeneficiary), ParameterDirection.Input))
 
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@PtrParticulars", DbType.String, IIf(.dlyPtrParticulars = "", DBNull.Value, .dlyPtrParticulars), ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@PtrParticulars", System.Data.DbType.String, IIf(.dlyPtrParticulars = "", DBNull.Value, .dlyPtrParticulars), ParameterDirection.Input))
                     ' A reference number of 0 is stored as NULL.
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@PtrRefNo", DbType.Int32, IIf(.dlyPtrRefNo = 0, DBNull.Value, .dlyPtrRefNo), ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@PtrRemAdd1", DbType.String, IIf(.dlyPtrRemAdd1 = "", DBNull.Value, .dlyPtrRemAdd1), ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@PtrRemAdd2", DbType.String, IIf(.dlyPtrRemAdd2 = "", DBNull.Value, .dlyPtrRemAdd2), ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@PtrRemAdd3", DbType.String, IIf(.dlyPtrRemAdd3 = "", DBNull.Value, .dlyPtrRemAdd3), ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@PtrRefNo", System.Data.DbType.Int32, IIf(.dlyPtrRefNo = 0, DBNull.Value, .dlyPtrRefNo), ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@PtrRemAdd1", System.Data.DbType.String, IIf(.dlyPtrRemAdd1 = "", DBNull.Value, .dlyPtrRemAdd1), ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@PtrRemAdd2", System.Data.DbType.String, IIf(.dlyPtrRemAdd2 = "", DBNull.Value, .dlyPtrRemAdd2), ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@PtrRemAdd3", System.Data.DbType.String, IIf(.dlyPtrRemAdd3 = "", DBNull.Value, .dlyPtrRemAdd3), ParameterDirection.Input))
 
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@RemCellPhoneNo", DbType.String, IIf(.dlyRemCellPhoneNo = "", DBNull.Value, .dlyRemCellPhoneNo), ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@RemOccupation", DbType.String, IIf(.dlyRemOccupation = "", DBNull.Value, .dlyRemOccupation), ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@RemIdentityNo", DbType.String, IIf(.dlyRemIdentityNo = "", DBNull.Value, .dlyRemIdentityNo), ParameterDirection.Input))
-
-
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@BenfAdd1", DbType.String, IIf(.dlyBenfAdd1 = "", DBNull.Value, .dlyBenfAdd1), ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@BenfAdd2", DbType.String, IIf(.dlyBenfAdd2 = "", DBNull.Value, .dlyBenfAdd2), ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@BenfAdd3", DbType.String, IIf(.dlyBenfAdd3 = "", DBNull.Value, .dlyBenfAdd3), ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@RemCellPhoneNo", System.Data.DbType.String, IIf(.dlyRemCellPhoneNo = "", DBNull.Value, .dlyRemCellPhoneNo), ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@RemOccupation", System.Data.DbType.String, IIf(.dlyRemOccupation = "", DBNull.Value, .dlyRemOccupation), ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@RemIdentityNo", System.Data.DbType.String, IIf(.dlyRemIdentityNo = "", DBNull.Value, .dlyRemIdentityNo), ParameterDirection.Input))
 
 
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@BenfCellPhoneNo", DbType.String, IIf(.dlyBenfCellPhoneNo = "", DBNull.Value, .dlyBenfCellPhoneNo), ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@BenfOccupation", DbType.String, IIf(.dlyBenfOccupation = "", DBNull.Value, .dlyBenfOccupation), ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@BenfIdentityNo", DbType.String, IIf(.dlyBenfIdentityNo = "", DBNull.Value, .dlyBenfIdentityNo), ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@BenfAdd1", System.Data.DbType.String, IIf(.dlyBenfAdd1 = "", DBNull.Value, .dlyBenfAdd1), ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@BenfAdd2", System.Data.DbType.String, IIf(.dlyBenfAdd2 = "", DBNull.Value, .dlyBenfAdd2), ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@BenfAdd3", System.Data.DbType.String, IIf(.dlyBenfAdd3 = "", DBNull.Value, .dlyBenfAdd3), ParameterDirection.Input))
+
+
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@BenfCellPhoneNo", System.Data.DbType.String, IIf(.dlyBenfCellPhoneNo = "", DBNull.Value, .dlyBenfCellPhoneNo), ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@BenfOccupation", System.Data.DbType.String, IIf(.dlyBenfOccupation = "", DBNull.Value, .dlyBenfOccupation), ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@BenfIdentityNo", System.Data.DbType.String, IIf(.dlyBenfIdentityNo = "", DBNull.Value, .dlyBenfIdentityNo), ParameterDirection.Input))
 
                     ' The two status parameters start as "" and 0 and are read back after the
                     ' call.
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@poutErrMsg", DbType.String, dbErrorMsg, ParameterDirection.InputOutput))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@poutReturnInd", DbType.Int16, iResult, ParameterDirection.InputOutput))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@poutErrMsg", System.Data.DbType.String, dbErrorMsg, ParameterDirection.InputOutput))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@poutReturnInd", System.Data.DbType.Int16, iResult, ParameterDirection.InputOutput))
 
                     iQResult = cmSP.ExecuteNonQuery
                     lAutoId = cmSP.Parameters("@Auto").Value

@@ -13,8 +13,6 @@ Partial Public Class dDailytransactions
     ''' Literal values are spliced into the text, and string inputs have single quotes doubled
     ''' first.
     ''' </summary>
-    Protected Const g_modName As String = "Solroza.Banking.CBS.CBSData.dDailytransactions"
-    Protected Const TableName As String = "Dailytransactions"
     Public Function WorkingSummary(ByVal iBranchCode As Integer, ByVal UserWise As Boolean, ByVal workingDate As Date, ByVal fromDate As Date, ByVal toDate As Date, Optional ByVal groupNm As String = "", Optional ByVal subGroupNm As String = "") As DataTable
         Dim dt As New DataTable
         Dim strSQL As New StringBuilder

@@ -106,12 +106,12 @@ Partial Public Class dIntCalc
             dCmd.CommandType = CommandType.StoredProcedure
             dCmd.CommandText = "lanvovex_GenerateDataForSavingInt"
 
-            dCmd.Parameters.Add(GetDBParameter(dCmd, "@strTemtblName", DbType.String, strTemtblName, ParameterDirection.Input))
-            dCmd.Parameters.Add(GetDBParameter(dCmd, "@dtUserInputStDate", DbType.Date, dtUserInputStDate, ParameterDirection.Input))
-            dCmd.Parameters.Add(GetDBParameter(dCmd, "@dtUserInputEndDate", DbType.Date, dtUserInputEndDate, ParameterDirection.Input))
+            dCmd.Parameters.Add(GetDBParameter(dCmd, "@strTemtblName", System.Data.DbType.String, strTemtblName, ParameterDirection.Input))
+            dCmd.Parameters.Add(GetDBParameter(dCmd, "@dtUserInputStDate", System.Data.DbType.Date, dtUserInputStDate, ParameterDirection.Input))
+            dCmd.Parameters.Add(GetDBParameter(dCmd, "@dtUserInputEndDate", System.Data.DbType.Date, dtUserInputEndDate, ParameterDirection.Input))
             ' The stored procedure takes the flag as an Int16, 1 for true and 0 for false.
-            dCmd.Parameters.Add(GetDBParameter(dCmd, "@mPartyEffect", DbType.Int16, IIf(mPartyEffect, 1, 0), ParameterDirection.Input))
-            dCmd.Parameters.Add(GetDBParameter(dCmd, "@mActype", DbType.Int64, mActype, ParameterDirection.Input))
+            dCmd.Parameters.Add(GetDBParameter(dCmd, "@mPartyEffect", System.Data.DbType.Int16, IIf(mPartyEffect, 1, 0), ParameterDirection.Input))
+            dCmd.Parameters.Add(GetDBParameter(dCmd, "@mActype", System.Data.DbType.Int64, mActype, ParameterDirection.Input))
             dAdpt = GetDataAdapter(dCmd)
             dAdpt.Fill(dtSavingIntCalc)
 
@@ -213,24 +213,24 @@ Partial Public Class dIntCalc
                 dCmd.CommandType = CommandType.StoredProcedure
                 dCmd.CommandText = "LANVOVEX_UpdateDetailforSBInt"
 
-                dCmd.Parameters.Add(GetDBParameter(dCmd, "@Acno", DbType.Int64, pAcno, ParameterDirection.Input))
-                dCmd.Parameters.Add(GetDBParameter(dCmd, "@pIntApplyDate", DbType.DateTime, pIntApplyDate, ParameterDirection.Input))
-                dCmd.Parameters.Add(GetDBParameter(dCmd, "@pBrCode", DbType.Int16, pBrCode, ParameterDirection.Input))
-                dCmd.Parameters.Add(GetDBParameter(dCmd, "@pIntFromDate", DbType.DateTime, pTmpIntFromDate, ParameterDirection.Input))
-                dCmd.Parameters.Add(GetDBParameter(dCmd, "@pToDate", DbType.DateTime, pToDate, ParameterDirection.Input))
-                dCmd.Parameters.Add(GetDBParameter(dCmd, "@pCrIntAmt", DbType.Currency, pCrIntAmt, ParameterDirection.Input))
-                dCmd.Parameters.Add(GetDBParameter(dCmd, "@pDrIntAmt", DbType.Currency, pDrIntAmt, ParameterDirection.Input))
-                dCmd.Parameters.Add(GetDBParameter(dCmd, "@pPenalIntAmt", DbType.Currency, pPenalIntAmt, ParameterDirection.Input))
-                dCmd.Parameters.Add(GetDBParameter(dCmd, "@pAgClgAmt", DbType.Currency, pAgClgAmt, ParameterDirection.Input))
-                dCmd.Parameters.Add(GetDBParameter(dCmd, "@pFLDSIQInt", DbType.Currency, pFLDSIQInt, ParameterDirection.Input))
-                dCmd.Parameters.Add(GetDBParameter(dCmd, "@pIntAccumAmt", DbType.Currency, pIntAccumAmt, ParameterDirection.Input))
+                dCmd.Parameters.Add(GetDBParameter(dCmd, "@Acno", System.Data.DbType.Int64, pAcno, ParameterDirection.Input))
+                dCmd.Parameters.Add(GetDBParameter(dCmd, "@pIntApplyDate", System.Data.DbType.DateTime, pIntApplyDate, ParameterDirection.Input))
+                dCmd.Parameters.Add(GetDBParameter(dCmd, "@pBrCode", System.Data.DbType.Int16, pBrCode, ParameterDirection.Input))
+                dCmd.Parameters.Add(GetDBParameter(dCmd, "@pIntFromDate", System.Data.DbType.DateTime, pTmpIntFromDate, ParameterDirection.Input))
+                dCmd.Parameters.Add(GetDBParameter(dCmd, "@pToDate", System.Data.DbType.DateTime, pToDate, ParameterDirection.Input))
+                dCmd.Parameters.Add(GetDBParameter(dCmd, "@pCrIntAmt", System.Data.DbType.Currency, pCrIntAmt, ParameterDirection.Input))
+                dCmd.Parameters.Add(GetDBParameter(dCmd, "@pDrIntAmt", System.Data.DbType.Currency, pDrIntAmt, ParameterDirection.Input))
+                dCmd.Parameters.Add(GetDBParameter(dCmd, "@pPenalIntAmt", System.Data.DbType.Currency, pPenalIntAmt, ParameterDirection.Input))
+                dCmd.Parameters.Add(GetDBParameter(dCmd, "@pAgClgAmt", System.Data.DbType.Currency, pAgClgAmt, ParameterDirection.Input))
+                dCmd.Parameters.Add(GetDBParameter(dCmd, "@pFLDSIQInt", System.Data.DbType.Currency, pFLDSIQInt, ParameterDirection.Input))
+                dCmd.Parameters.Add(GetDBParameter(dCmd, "@pIntAccumAmt", System.Data.DbType.Currency, pIntAccumAmt, ParameterDirection.Input))
 
-                dCmd.Parameters.Add(GetDBParameter(dCmd, "@pIntInd7", DbType.Currency, pIntInd7, ParameterDirection.Input))
-                dCmd.Parameters.Add(GetDBParameter(dCmd, "@pDrIntInd", DbType.Int16, pDrIntInd, ParameterDirection.Input))
-                dCmd.Parameters.Add(GetDBParameter(dCmd, "@pCrIntInd", DbType.Int16, pCrIntInd, ParameterDirection.Input))
-                dCmd.Parameters.Add(GetDBParameter(dCmd, "@pPnlIntInd", DbType.Int16, pPnlIntInd, ParameterDirection.Input))
-                dCmd.Parameters.Add(GetDBParameter(dCmd, "@pTaxOnDrInt", DbType.Currency, pTaxOnDrInt, ParameterDirection.Input))
-                dCmd.Parameters.Add(GetDBParameter(dCmd, "@pTaxOnCrInt", DbType.Currency, pTaxOnCrInt, ParameterDirection.Input))
+                dCmd.Parameters.Add(GetDBParameter(dCmd, "@pIntInd7", System.Data.DbType.Currency, pIntInd7, ParameterDirection.Input))
+                dCmd.Parameters.Add(GetDBParameter(dCmd, "@pDrIntInd", System.Data.DbType.Int16, pDrIntInd, ParameterDirection.Input))
+                dCmd.Parameters.Add(GetDBParameter(dCmd, "@pCrIntInd", System.Data.DbType.Int16, pCrIntInd, ParameterDirection.Input))
+                dCmd.Parameters.Add(GetDBParameter(dCmd, "@pPnlIntInd", System.Data.DbType.Int16, pPnlIntInd, ParameterDirection.Input))
+                dCmd.Parameters.Add(GetDBParameter(dCmd, "@pTaxOnDrInt", System.Data.DbType.Currency, pTaxOnDrInt, ParameterDirection.Input))
+                dCmd.Parameters.Add(GetDBParameter(dCmd, "@pTaxOnCrInt", System.Data.DbType.Currency, pTaxOnCrInt, ParameterDirection.Input))
                 dCmd.ExecuteNonQuery()
                 InsertIntApplDtl_FromIntApply_Through_SP = True
             End With

@@ -671,98 +671,98 @@ Public Class dInterBranchGLPLTransfer : Inherits DataCommon
                     cm.CommandType = CommandType.StoredProcedure
                     cm.CommandText = "vstlProc_DailyTransInsert"
 
-                    cm.Parameters.Add(GetDBParameter(cm, "@pCheckSum", DbType.String, cstKeyGenID, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@Auto", DbType.Int32, _vchAutoOutputValue, ParameterDirection.Output)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@TrnDate", DbType.DateTime, .dlyTrnDate, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@BranchCode", DbType.Int16, .dlyBranchCode, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@Acno", DbType.Int64, .dlyAcno, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@DepositNumber", DbType.Int16, .dlyDepositNumber, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@Status", DbType.Int16, .dlyStatus, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@Type", DbType.Int16, .dlyTrnType, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@CrDr", DbType.Int16, .dlyCrDr, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@Amount", DbType.Decimal, .dlyTrnAmount, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@WorkingBalance", DbType.Int16, 0, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@Particulars", DbType.String, .dlyParticulars, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@pCheckSum", System.Data.DbType.String, cstKeyGenID, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@Auto", System.Data.DbType.Int32, _vchAutoOutputValue, ParameterDirection.Output)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@TrnDate", System.Data.DbType.DateTime, .dlyTrnDate, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@BranchCode", System.Data.DbType.Int16, .dlyBranchCode, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@Acno", System.Data.DbType.Int64, .dlyAcno, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@DepositNumber", System.Data.DbType.Int16, .dlyDepositNumber, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@Status", System.Data.DbType.Int16, .dlyStatus, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@Type", System.Data.DbType.Int16, .dlyTrnType, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@CrDr", System.Data.DbType.Int16, .dlyCrDr, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@Amount", System.Data.DbType.Decimal, .dlyTrnAmount, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@WorkingBalance", System.Data.DbType.Int16, 0, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@Particulars", System.Data.DbType.String, .dlyParticulars, ParameterDirection.Input)) ' => cParam
 
-                    cm.Parameters.Add(GetDBParameter(cm, "@AcType", DbType.Int16, get_gAccountType(.dlyAcno), ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@LedgerNumber", DbType.Int16, 0, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@AcType", System.Data.DbType.Int16, get_gAccountType(.dlyAcno), ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@LedgerNumber", System.Data.DbType.Int16, 0, ParameterDirection.Input)) ' => cParam
                     ' A cheque number of zero is sent as DBNull here, while the Oracle path sends
                     ' 0.
-                    cm.Parameters.Add(GetDBParameter(cm, "@ChequeNumber", DbType.Int32, IIf(.dlyChequeNo = 0, DBNull.Value, .dlyChequeNo), ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@ChequeAlpha", DbType.String, "", ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@ChequeDate", DbType.DateTime, .dlyChequeDate, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@PassingIndicator", DbType.Int16, DBNull.Value, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@LoanAdjIndicator", DbType.Int16, DBNull.Value, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@FriTransIndicator", DbType.Int16, DBNull.Value, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@VoucherNumber", DbType.Int32, DBNull.Value, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@VoucherTakenFrom", DbType.Int16, .dlyVoucherTakenFrom, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@VoucherType", DbType.Int16, .dlyVoucherType, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@ScrollID", DbType.Int32, .dlyScrollID, ParameterDirection.InputOutput)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@ChequeNumber", System.Data.DbType.Int32, IIf(.dlyChequeNo = 0, DBNull.Value, .dlyChequeNo), ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@ChequeAlpha", System.Data.DbType.String, "", ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@ChequeDate", System.Data.DbType.DateTime, .dlyChequeDate, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@PassingIndicator", System.Data.DbType.Int16, DBNull.Value, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@LoanAdjIndicator", System.Data.DbType.Int16, DBNull.Value, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@FriTransIndicator", System.Data.DbType.Int16, DBNull.Value, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@VoucherNumber", System.Data.DbType.Int32, DBNull.Value, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@VoucherTakenFrom", System.Data.DbType.Int16, .dlyVoucherTakenFrom, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@VoucherType", System.Data.DbType.Int16, .dlyVoucherType, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@ScrollID", System.Data.DbType.Int32, .dlyScrollID, ParameterDirection.InputOutput)) ' => cParam
                     ' TokenID is trimmed on this path only.
-                    cm.Parameters.Add(GetDBParameter(cm, "@TokenID", DbType.String, Trim(.TokenID & ""), ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@TDBatchNumber", DbType.Int32, .dlyTDBatchNo, ParameterDirection.InputOutput)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@CashierAuto", DbType.Int32, 0, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@CashierOption", DbType.Int16, 0, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@AdviceFlag", DbType.Int16, 0, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@DenominationFlag", DbType.Int16, 1, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@SystemGenerated", DbType.Int16, .dlySystemGenerated, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@CorrectionInd", DbType.Int16, DBNull.Value, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@CorrectionTime", DbType.DateTime, DBNull.Value, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@CorrectionOperator", DbType.Int32, DBNull.Value, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@CorrectionAuthoriser", DbType.Int32, DBNull.Value, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@CorrectionNode", DbType.Int16, DBNull.Value, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@ValueDate", DbType.DateTime, .dlyValueDate, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@PrintedInPassBook", DbType.Int16, 0, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@EntryTime", DbType.DateTime, Now, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@EntryNode", DbType.Int16, .EntryNode, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@AuthorisationTime", DbType.DateTime, Now, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@AuthorisationNode", DbType.Int16, .dlyAuthoNode, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@Operator", DbType.Int32, .dlyOperator, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@Supervisor", DbType.Int32, .dlySupervisor, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@Authorised", DbType.Int16, .dlyAuthorised, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@ChannelID", DbType.Int16, DBNull.Value, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@ChannelSubID", DbType.Int16, DBNull.Value, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@TokenID", System.Data.DbType.String, Trim(.TokenID & ""), ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@TDBatchNumber", System.Data.DbType.Int32, .dlyTDBatchNo, ParameterDirection.InputOutput)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@CashierAuto", System.Data.DbType.Int32, 0, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@CashierOption", System.Data.DbType.Int16, 0, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@AdviceFlag", System.Data.DbType.Int16, 0, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@DenominationFlag", System.Data.DbType.Int16, 1, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@SystemGenerated", System.Data.DbType.Int16, .dlySystemGenerated, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@CorrectionInd", System.Data.DbType.Int16, DBNull.Value, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@CorrectionTime", System.Data.DbType.DateTime, DBNull.Value, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@CorrectionOperator", System.Data.DbType.Int32, DBNull.Value, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@CorrectionAuthoriser", System.Data.DbType.Int32, DBNull.Value, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@CorrectionNode", System.Data.DbType.Int16, DBNull.Value, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@ValueDate", System.Data.DbType.DateTime, .dlyValueDate, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@PrintedInPassBook", System.Data.DbType.Int16, 0, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@EntryTime", System.Data.DbType.DateTime, Now, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@EntryNode", System.Data.DbType.Int16, .EntryNode, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@AuthorisationTime", System.Data.DbType.DateTime, Now, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@AuthorisationNode", System.Data.DbType.Int16, .dlyAuthoNode, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@Operator", System.Data.DbType.Int32, .dlyOperator, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@Supervisor", System.Data.DbType.Int32, .dlySupervisor, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@Authorised", System.Data.DbType.Int16, .dlyAuthorised, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@ChannelID", System.Data.DbType.Int16, DBNull.Value, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@ChannelSubID", System.Data.DbType.Int16, DBNull.Value, ParameterDirection.Input)) ' => cParam
                     If Val(ConfigurationManager.AppSettings("stopalert") & "") = 1 Then
-                        cm.Parameters.Add(GetDBParameter(cm, "@PrintAdvice", DbType.Int16, 2, ParameterDirection.Input)) ' => cParam
+                        cm.Parameters.Add(GetDBParameter(cm, "@PrintAdvice", System.Data.DbType.Int16, 2, ParameterDirection.Input)) ' => cParam
                     Else
-                        cm.Parameters.Add(GetDBParameter(cm, "@PrintAdvice", DbType.Int16, DBNull.Value, ParameterDirection.Input)) ' => cParam
+                        cm.Parameters.Add(GetDBParameter(cm, "@PrintAdvice", System.Data.DbType.Int16, DBNull.Value, ParameterDirection.Input)) ' => cParam
                     End If
-                    cm.Parameters.Add(GetDBParameter(cm, "@PrintVoucher", DbType.Int16, DBNull.Value, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@PrintReceipt", DbType.Int16, 0, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@PrintImmediate", DbType.Int16, 0, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@TransactionCode", DbType.Int32, .dlyTransactionCode, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@RejectCode", DbType.Int16, DBNull.Value, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@ActualCharge", DbType.Decimal, .dlyActualChg, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@OffLineInd", DbType.Int16, 0, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@FundsTrf", DbType.Int16, .dlyFundsTrf, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@DeleteFlag", DbType.Int16, DBNull.Value, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@CurrencyCode", DbType.String, .dlyCurrencyCode, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@CurrencyRate", DbType.Decimal, .dlyCurrencyRate, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@CurrencyAmount", DbType.Decimal, .dlyCurrencyAmt, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@TrnProcessType", DbType.Int16, .dlyTrnProcessType, ParameterDirection.Input)) ' => cParam
-                    cm.Parameters.Add(GetDBParameter(cm, "@Commission", DbType.Decimal, .dlyCommission, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@PrintVoucher", System.Data.DbType.Int16, DBNull.Value, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@PrintReceipt", System.Data.DbType.Int16, 0, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@PrintImmediate", System.Data.DbType.Int16, 0, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@TransactionCode", System.Data.DbType.Int32, .dlyTransactionCode, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@RejectCode", System.Data.DbType.Int16, DBNull.Value, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@ActualCharge", System.Data.DbType.Decimal, .dlyActualChg, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@OffLineInd", System.Data.DbType.Int16, 0, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@FundsTrf", System.Data.DbType.Int16, .dlyFundsTrf, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@DeleteFlag", System.Data.DbType.Int16, DBNull.Value, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@CurrencyCode", System.Data.DbType.String, .dlyCurrencyCode, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@CurrencyRate", System.Data.DbType.Decimal, .dlyCurrencyRate, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@CurrencyAmount", System.Data.DbType.Decimal, .dlyCurrencyAmt, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@TrnProcessType", System.Data.DbType.Int16, .dlyTrnProcessType, ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@Commission", System.Data.DbType.Decimal, .dlyCommission, ParameterDirection.Input)) ' => cParam
 
                     ' Empty optional strings go as DBNull on this path; the Oracle path sends them
                     ' as empty strings.
-                    cm.Parameters.Add(GetDBParameter(cm, "@SubTrfCode", DbType.String, IIf(.dlySubTrfCode = "", DBNull.Value, .dlySubTrfCode), ParameterDirection.Input))
-                    cm.Parameters.Add(GetDBParameter(cm, "@RemmiterName", DbType.String, IIf(.dlyRemmiterName = "", DBNull.Value, .dlyRemmiterName), ParameterDirection.Input))
-                    cm.Parameters.Add(GetDBParameter(cm, "@Beneficiary", DbType.String, IIf(.dlyBeneficiary = "", DBNull.Value, .dlyBeneficiary), ParameterDirection.Input))
-                    cm.Parameters.Add(GetDBParameter(cm, "@PtrParticulars", DbType.String, IIf(.dlyPtrParticulars = "", DBNull.Value, .dlyPtrParticulars), ParameterDirection.Input))
-                    cm.Parameters.Add(GetDBParameter(cm, "@PtrRefNo", DbType.Int32, IIf(.dlyPtrRefNo = 0, DBNull.Value, .dlyPtrRefNo), ParameterDirection.Input))
-                    cm.Parameters.Add(GetDBParameter(cm, "@PtrRemAdd1", DbType.String, IIf(.dlyPtrRemAdd1 = "", DBNull.Value, .dlyPtrRemAdd1), ParameterDirection.Input))
-                    cm.Parameters.Add(GetDBParameter(cm, "@PtrRemAdd2", DbType.String, IIf(.dlyPtrRemAdd2 = "", DBNull.Value, .dlyPtrRemAdd2), ParameterDirection.Input))
-                    cm.Parameters.Add(GetDBParameter(cm, "@PtrRemAdd3", DbType.String, IIf(.dlyPtrRemAdd3 = "", DBNull.Value, .dlyPtrRemAdd3), ParameterDirection.Input))
-                    cm.Parameters.Add(GetDBParameter(cm, "@RemCellPhoneNo", DbType.String, IIf(.dlyRemCellPhoneNo = "", DBNull.Value, .dlyRemCellPhoneNo), ParameterDirection.Input))
-                    cm.Parameters.Add(GetDBParameter(cm, "@RemOccupation", DbType.String, IIf(.dlyRemOccupation = "", DBNull.Value, .dlyRemOccupation), ParameterDirection.Input))
-                    cm.Parameters.Add(GetDBParameter(cm, "@RemIdentityNo", DbType.String, IIf(.dlyRemIdentityNo = "", DBNull.Value, .dlyRemIdentityNo), ParameterDirection.Input))
-                    cm.Parameters.Add(GetDBParameter(cm, "@BenfAdd1", DbType.String, IIf(.dlyBenfAdd1 = "", DBNull.Value, .dlyBenfAdd1), ParameterDirection.Input))
-                    cm.Parameters.Add(GetDBParameter(cm, "@BenfAdd2", DbType.String, IIf(.dlyBenfAdd2 = "", DBNull.Value, .dlyBenfAdd2), ParameterDirection.Input))
-                    cm.Parameters.Add(GetDBParameter(cm, "@BenfAdd3", DbType.String, IIf(.dlyBenfAdd3 = "", DBNull.Value, .dlyBenfAdd3), ParameterDirection.Input))
-                    cm.Parameters.Add(GetDBParameter(cm, "@BenfCellPhoneNo", DbType.String, IIf(.dlyBenfCellPhoneNo = "", DBNull.Value, .dlyBenfCellPhoneNo), ParameterDirection.Input))
-                    cm.Parameters.Add(GetDBParameter(cm, "@BenfOccupation", DbType.String, IIf(.dlyBenfOccupation = "", DBNull.Value, .dlyBenfOccupation), ParameterDirection.Input))
-                    cm.Parameters.Add(GetDBParameter(cm, "@BenfIdentityNo", DbType.String, IIf(.dlyBenfIdentityNo = "", DBNull.Value, .dlyBenfIdentityNo), ParameterDirection.Input))
-                    cm.Parameters.Add(GetDBParameter(cm, "@poutErrMsg", DbType.String, ErrorDesc, ParameterDirection.Output))
-                    cm.Parameters.Add(GetDBParameter(cm, "@poutReturnInd", DbType.Int16, _retIntOutputValue, ParameterDirection.InputOutput)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@SubTrfCode", System.Data.DbType.String, IIf(.dlySubTrfCode = "", DBNull.Value, .dlySubTrfCode), ParameterDirection.Input))
+                    cm.Parameters.Add(GetDBParameter(cm, "@RemmiterName", System.Data.DbType.String, IIf(.dlyRemmiterName = "", DBNull.Value, .dlyRemmiterName), ParameterDirection.Input))
+                    cm.Parameters.Add(GetDBParameter(cm, "@Beneficiary", System.Data.DbType.String, IIf(.dlyBeneficiary = "", DBNull.Value, .dlyBeneficiary), ParameterDirection.Input))
+                    cm.Parameters.Add(GetDBParameter(cm, "@PtrParticulars", System.Data.DbType.String, IIf(.dlyPtrParticulars = "", DBNull.Value, .dlyPtrParticulars), ParameterDirection.Input))
+                    cm.Parameters.Add(GetDBParameter(cm, "@PtrRefNo", System.Data.DbType.Int32, IIf(.dlyPtrRefNo = 0, DBNull.Value, .dlyPtrRefNo), ParameterDirection.Input))
+                    cm.Parameters.Add(GetDBParameter(cm, "@PtrRemAdd1", System.Data.DbType.String, IIf(.dlyPtrRemAdd1 = "", DBNull.Value, .dlyPtrRemAdd1), ParameterDirection.Input))
+                    cm.Parameters.Add(GetDBParameter(cm, "@PtrRemAdd2", System.Data.DbType.String, IIf(.dlyPtrRemAdd2 = "", DBNull.Value, .dlyPtrRemAdd2), ParameterDirection.Input))
+                    cm.Parameters.Add(GetDBParameter(cm, "@PtrRemAdd3", System.Data.DbType.String, IIf(.dlyPtrRemAdd3 = "", DBNull.Value, .dlyPtrRemAdd3), ParameterDirection.Input))
+                    cm.Parameters.Add(GetDBParameter(cm, "@RemCellPhoneNo", System.Data.DbType.String, IIf(.dlyRemCellPhoneNo = "", DBNull.Value, .dlyRemCellPhoneNo), ParameterDirection.Input))
+                    cm.Parameters.Add(GetDBParameter(cm, "@RemOccupation", System.Data.DbType.String, IIf(.dlyRemOccupation = "", DBNull.Value, .dlyRemOccupation), ParameterDirection.Input))
+                    cm.Parameters.Add(GetDBParameter(cm, "@RemIdentityNo", System.Data.DbType.String, IIf(.dlyRemIdentityNo = "", DBNull.Value, .dlyRemIdentityNo), ParameterDirection.Input))
+                    cm.Parameters.Add(GetDBParameter(cm, "@BenfAdd1", System.Data.DbType.String, IIf(.dlyBenfAdd1 = "", DBNull.Value, .dlyBenfAdd1), ParameterDirection.Input))
+                    cm.Parameters.Add(GetDBParameter(cm, "@BenfAdd2", System.Data.DbType.String, IIf(.dlyBenfAdd2 = "", DBNull.Value, .dlyBenfAdd2), ParameterDirection.Input))
+                    cm.Parameters.Add(GetDBParameter(cm, "@BenfAdd3", System.Data.DbType.String, IIf(.dlyBenfAdd3 = "", DBNull.Value, .dlyBenfAdd3), ParameterDirection.Input))
+                    cm.Parameters.Add(GetDBParameter(cm, "@BenfCellPhoneNo", System.Data.DbType.String, IIf(.dlyBenfCellPhoneNo = "", DBNull.Value, .dlyBenfCellPhoneNo), ParameterDirection.Input))
+                    cm.Parameters.Add(GetDBParameter(cm, "@BenfOccupation", System.Data.DbType.String, IIf(.dlyBenfOccupation = "", DBNull.Value, .dlyBenfOccupation), ParameterDirection.Input))
+                    cm.Parameters.Add(GetDBParameter(cm, "@BenfIdentityNo", System.Data.DbType.String, IIf(.dlyBenfIdentityNo = "", DBNull.Value, .dlyBenfIdentityNo), ParameterDirection.Input))
+                    cm.Parameters.Add(GetDBParameter(cm, "@poutErrMsg", System.Data.DbType.String, ErrorDesc, ParameterDirection.Output))
+                    cm.Parameters.Add(GetDBParameter(cm, "@poutReturnInd", System.Data.DbType.Int16, _retIntOutputValue, ParameterDirection.InputOutput)) ' => cParam
                     cm.ExecuteNonQuery()
 
                     ' A null from the procedure in @Auto, @ScrollID or @TDBatchNumber makes these
