@@ -741,6 +741,7 @@ Public Class EnumClass
         Expenditure
         Liability
         Income
+        Trading
     End Enum
 
     Public Enum BankCrLineStatusEnum
@@ -836,6 +837,8 @@ Public Class EnumClass
         NomineesBank
         SYNOROBank
         ZALLETOKar
+        Overseas
+        NonScheduledUCB
     End Enum
 
     Public Enum BankNatureEnum
@@ -1074,6 +1077,7 @@ Public Class EnumClass
         FENMELIO
         [Private]
         RBI_CBS
+        enmBankNature_BranchBanking
     End Enum
 
     Public Enum BankNatureLDB
@@ -1128,6 +1132,8 @@ Public Class EnumClass
         FOutstation
         FLocal
         FClearing
+        Outward
+        Purchased
     End Enum
 
     Public Enum BaseType
@@ -2777,6 +2783,8 @@ Public Class EnumClass
     Public Enum enumStatus
         statusDeleted
         statusGood
+        CBS_STATUS_PENDING_TO_MAJOR
+        CBS_STATUS_IRREGULAR
     End Enum
 
     Public Enum EnumTDInterestReference
@@ -6845,4 +6853,94 @@ Public Class EnumClass
         Yes = 1
     End Enum
 
+    Public Enum BillKind
+        OwnBranch
+        OtherBranch
+        OtherInstitute
+        AgentBranch
+    End Enum
+
+    Public Enum eAccountType
+        ACCOUNT_TYPE_CASHCREDIT
+        ACCOUNT_TYPE_LOANS
+        Cash
+        Deposit
+        DepositLoans
+        DepositsScheme
+        FDAccounts
+        Guarantee
+        ID_CC_ACCOUNT
+        ID_LOAN_ACCOUNT
+        Loan
+        Loans
+        Locker
+        RecurringAccount
+        SBAccounts
+        Saving
+        TermDeposit
+        eCurrentAndSavings
+        eDeposits
+        eGLPL
+        eLoans
+        eLocker
+        ePayorder
+    End Enum
+
+    Public Enum eDepositOption
+        ExtensionOnly
+        DepDateChange
+        AcNoChange
+    End Enum
+
+    Public Enum eFixedDepositOptionType
+        IntReversal
+        RateChange
+        RenewalRequest
+    End Enum
+
+    Public Enum enumLineType
+        enmLineType_SingleLine
+        enmLineType_Total2
+        enmLineType_Total3
+    End Enum
+
+    Public Enum EnumTransactionReasonCode
+        CBS_TRANS_REASON_CODE_INOP_AC_ACTIVET
+        CBS_TRANS_REASON_CODE_DORMANT_AC_ACTIVET
+    End Enum
+
+    Public Enum ern_Such_Line_Type
+        Next_Line
+        Page_Break
+        Page_End
+    End Enum
+
+    Public Enum GLBalanceSheetType
+        AssetOrExpense = 1
+        LiabilityOrIncome = 2
+    End Enum
+
+    Public Enum PatternTypeEnum
+        TDS
+    End Enum
+
+    Public Enum PrintVouEnum
+        Printed = 1
+    End Enum
+
+    Public Enum RemitBrParameterEnum
+        Printing
+    End Enum
+
+    Public Enum UserDeptWiseAuth
+        EnableDeptWiseAuth = 1
+    End Enum
+
 End Class
+
+''' <summary>
+''' The database a data class sends a statement to (IBB: the inter-bank club database of TrnNetClub).
+''' </summary>
+Public Enum Database
+    IBB
+End Enum

@@ -45,7 +45,7 @@ Public Class dMBUserMaster : Inherits DataCommon
             ' customer's phone contains the same digits.
             sSQL = "Select " & dbHelper.GetFieldNames(TableName, "MB") & " from MBUserMaster MB, Customer C " & _
                    " where MB.CustID=C.Code and MB.PIN='" & _
-                   objSolroza.Encrypt3Des(pPin, Solroza.General.clsFunctions.eSoftware.Solroza_Banking_System) & "' " & _
+                   objSolroza.Encrypt3Des(pPin, Solroza.General.clsFunctions.eSoftware.swCBS) & "' " & _
                    " and C.CellPhone like '%" & SqlQuote(Right(pCellNo, CInt(pCellNoLength))) & "%'"
             Return OpenDataTable(sSQL, TableName, True)
         Catch ex As Exception

@@ -77,7 +77,7 @@ Public Class dOtherBankEmpMaster
             Me.ExecuteQuery(pQuery, True)
             Return True
         Catch ex As Exception
-            Throw LANVOVEXError(ex, "RemoveHistroy")
+            Throw LANVOVEXError(ex, "RemoveHistroy", gModuleName)
         Finally
 
         End Try

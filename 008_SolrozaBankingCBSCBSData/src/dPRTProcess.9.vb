@@ -103,7 +103,7 @@ Partial Public Class dPRTProcess
                 .Append("and s.actype = t.code  and UPPER(s.currencycode) = UPPER(t.currencycode) and s.basetype between 4 and 5 and ")
                 .Append(IIf(UCase(CustInd) = "A", "am.acno", "c.code") & " Between " & _
                     StAcno & " and " & EndAcno)
-                If getBankNature() <> NatureOfBank.CreditCooperativeSocieties Then   'Taking Surety in Query
+                If getBankNature() <> BankNatureEnum.CreditSociety Then   'Taking Surety in Query
                     If pAllSurety = False Then
                         ' Without pAllSurety each account keeps only its lowest SuretyCode
                         ' guarantor, or its single row with null surety columns when it has

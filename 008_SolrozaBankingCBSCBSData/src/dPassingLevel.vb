@@ -65,7 +65,7 @@ Public Class dPassingLevel
     ''' <summary>
     ''' CodeList returns only the distinct codes. Any other option returns the localised list.
     ''' </summary>
-    Public Function GetList(ByVal intListOpt As Enums.myListOptions) As DataTable
+    Public Function GetList(ByVal intListOpt As Enums.EnumClass.myListOptions) As DataTable
         GetList = Nothing
 
         Try
@@ -157,7 +157,7 @@ Public Class dPassingLevel
     ''' Returns the user's limit for one transaction kind at the given branch grade, with a null
     ''' column read as 0. The user and the level must share a currency code.
     ''' </summary>
-    Public Function GetUserslevelLimit(ByVal intUserCode As Integer, ByVal shtBranchGrade As Short, ByVal Transtype As Enums.TransLevelLimitList) As Decimal
+    Public Function GetUserslevelLimit(ByVal intUserCode As Integer, ByVal shtBranchGrade As Short, ByVal Transtype As Enums.EnumClass.TransLevelLimitList) As Decimal
         Dim objLimit As New Object
         Dim strSql, strTranstype As String
         Try
@@ -199,7 +199,7 @@ Public Class dPassingLevel
     ''' currency, and the level is taken at the grade of the given branch. Credit reads
     ''' CreditCashThreshold, and every other nature reads DebitCashThreshold.
     ''' </summary>
-    Public Function GetThresholdLimit(ByVal intUserCode As Integer, ByVal pCurrencyCode As String, ByVal intBranchCode As Integer, ByVal pTransType As Enums.TransactionNatureEnum) As Decimal
+    Public Function GetThresholdLimit(ByVal intUserCode As Integer, ByVal pCurrencyCode As String, ByVal intBranchCode As Integer, ByVal pTransType As Enums.EnumClass.TransactionNatureEnum) As Decimal
 
         Dim objThreshold As New Object
         Dim strSql, strTranstype As String

@@ -51,7 +51,7 @@ Public Class dRegions : Inherits DataCommon
       ' database type returns an empty table.
       If Me.DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
         rsTemp = RunSPReturnRS("Region_GetList", _
-           New Object() {New Object() {"@Option", DbType.Int16, 2, intListOpt}})
+           New Object() {New Object() {"@Option", System.Data.DbType.Int16, 2, intListOpt}})
       ElseIf Me.DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
         ' The integer list returns codes only, ordered by code. Otherwise it returns code and
         ' trimmed name, ordered by name.

@@ -44,6 +44,23 @@ Public Class dRunningNumbers
    End Function
 
    ''' <summary>
+   ''' Adds one to the Value of the item's RunningNumbers row, saves the row and returns the new value.
+   ''' An item with no row (or no name in GetRunningNumberItemName) throws.
+   ''' </summary>
+   Public Function NextNumber(ByVal pItemCode As EnumClass.RunningNumbersEnum) As Double
+      Dim rs As DataTable
+      Try
+         rs = GetRecord(GetRunningNumberItemName(pItemCode))
+         If rs.Rows.Count = 0 Then Throw New Exception("No RunningNumbers row for " & pItemCode.ToString())
+         rs.Rows(0)("Value") = Val(rs.Rows(0)("Value") & "") + 1
+         InsertUpdateRecord(rs)
+         Return CDbl(rs.Rows(0)("Value"))
+      Catch Excep As Exception
+         Throw LANVOVEXError(Excep, "NextNumber", gModuleName, True)
+      End Try
+   End Function
+
+   ''' <summary>
    ''' Maps a running-number kind to the Name stored in RunningNumbers. Members not listed return
    ''' Nothing.
    ''' </summary>

@@ -3,11 +3,6 @@ Imports Solroza.Banking.CBS.Enums
 Partial Public Class dSTRCashTransfer
     Inherits clsCommon
 
-    Protected Const gModuleName As String = "Solroza.Banking.CBS.CBSData.dSTRCashTransfer"
-    ''' <summary>
-    ''' The nested calls made for pCrdr 4 share this field, and each call sets it before use.
-    ''' </summary>
-    Private TempTable As String
 
     ''' <summary>
     ''' Fills a staging table with the selected transactions and returns one fixed-width report line

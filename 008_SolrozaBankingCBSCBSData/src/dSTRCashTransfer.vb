@@ -17,8 +17,8 @@ Public Partial Class dSTRCashTransfer
     ''' below 7, and 4 runs 1 and 2 and merges them. With blnInsert True it only fills the work
     ''' table and returns Nothing. dtCSV receives the same lines split into columns.
     ''' </summary>
-    Public Function GetCBSTRN(ByVal pFAcno As Double, ByVal pTAcno As Double, ByVal pFDate _
-    , ByVal pTDate, ByVal pFAmt As Decimal, ByVal pTAmt As Decimal, ByVal pCrdr As Integer, WorkingDate As Date _
+    Public Function GetCBSTRN(ByVal pFAcno As Double, ByVal pTAcno As Double, ByVal pFDate As Object _
+    , ByVal pTDate As Object, ByVal pFAmt As Decimal, ByVal pTAmt As Decimal, ByVal pCrdr As Integer, WorkingDate As Date _
     , Optional ByVal TrnLimitAmount As Double = 0, Optional ByVal blnInsert As Boolean = False, Optional ByRef dtCSV As DataTable = Nothing) As DataTable
 
         Dim qry As String = String.Empty

@@ -215,7 +215,7 @@ Public Class dStatementByEmail
             End If
             If blnForChangePwd Then
                 ofunc = New Solroza.General.clsFunctions
-                OldPassword = ofunc.Encrypt3Des(Trim(pOldPassword), Solroza.General.clsFunctions.eSoftware.VSTL)
+                OldPassword = ofunc.Encrypt3Des(Trim(pOldPassword), Solroza.General.clsFunctions.eSoftware.swCBS)
                 ' With no existing row there is nothing to check, so the password path can set
                 ' a first password without an old one.
                 If rs.Rows.Count > 0 Then
@@ -236,7 +236,7 @@ Public Class dStatementByEmail
                     ErrorStr = "Password can not be Blank"
                     Return False
                 End If
-                NewPassword = ofunc.Encrypt3Des(Trim(pNewPassword), Solroza.General.clsFunctions.eSoftware.VSTL)
+                NewPassword = ofunc.Encrypt3Des(Trim(pNewPassword), Solroza.General.clsFunctions.eSoftware.swCBS)
                 rsr = rs.NewRow
                 rs.Rows.Add(rsr)
                 If (DBType = DataBaseTypeEnum.Oracle) Then
@@ -261,7 +261,7 @@ Public Class dStatementByEmail
                         Return False
                     End If
                     ofunc = New Solroza.General.clsFunctions
-                    NewPassword = ofunc.Encrypt3Des(Trim(pNewPassword), Solroza.General.clsFunctions.eSoftware.VSTL)
+                    NewPassword = ofunc.Encrypt3Des(Trim(pNewPassword), Solroza.General.clsFunctions.eSoftware.swCBS)
                 End If
                 rsr = rs.NewRow
                 rs.Rows.Add(rsr)

@@ -351,7 +351,7 @@ Public Class dTDSRatePattern
             Dim strQry As String
             ' Lists only unauthorised rows of TDS-type patterns. The inner joins drop rows whose
             ' pattern code or operator has no match in patternmaster or users.
-            strQry = "select p.description,TDSrate,createdate,startingdate,endingdate,minrate,maxrate,u.alphacode,remarks,pl.TDSno,pl.operator from TDSRatePattern pl, patternmaster p,users u where u.code=pl.operator and p.code=pl.TDSno " & " and p.type=" & Enums.PatternType.TDS & " and pl.authorised=0"
+            strQry = "select p.description,TDSrate,createdate,startingdate,endingdate,minrate,maxrate,u.alphacode,remarks,pl.TDSno,pl.operator from TDSRatePattern pl, patternmaster p,users u where u.code=pl.operator and p.code=pl.TDSno " & " and p.type=" & EnumClass.PatternTypeEnum.TDS & " and pl.authorised=0"
             rec = OpenDataTable(strQry, TableName)
             Return rec
         Catch ex As Exception

@@ -160,7 +160,7 @@ Public Class dTerminals
         Dim cmd As New OleDbCommand
         Try
             With cmd
-                .Connection = Conn
+                .Connection = getConnObj()
                 .CommandType = CommandType.StoredProcedure
                 .CommandText = "CountTotalTerminals"
                 If DBType = EnumClass.DataBaseTypeEnum.Oracle Then

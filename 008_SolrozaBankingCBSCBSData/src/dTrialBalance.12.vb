@@ -43,7 +43,7 @@ Partial Public Class dTrialBalance
 
             ' Only Trading-type groups are read, and IndexId sets the order in which they appear
             ' in the statement.
-            dtGLGrp = OpenDataTable("select code from BalanceSheetGroupMst where BalancesheetType = " & BalanceSheetType.Trading & " Order By IndexId", "BalanceSheetGroupMst", False)
+            dtGLGrp = OpenDataTable("select code from BalanceSheetGroupMst where BalancesheetType = " & BalanceSheetEnum.Trading & " Order By IndexId", "BalanceSheetGroupMst", False)
 
             Dim rowSubGrp As DataRow
             Dim rowGLGrp As DataRow

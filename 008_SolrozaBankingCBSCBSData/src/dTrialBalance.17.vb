@@ -81,21 +81,21 @@ Partial Public Class dTrialBalance
             Else
                 cmdSP_TB.CommandText = "vstl_GetTrialBalnceLandscape"
             End If
-            cmdSP_TB.Parameters.Add(GetDBParameter(cmdSP_TB, "@Date", DbType.DateTime, pDate, ParameterDirection.Input))
-            cmdSP_TB.Parameters.Add(GetDBParameter(cmdSP_TB, "@BranchCode", DbType.Int16, pBranchCode, ParameterDirection.Input))
-            cmdSP_TB.Parameters.Add(GetDBParameter(cmdSP_TB, "@dblCurrRate", DbType.Decimal, pdblCurrRate, ParameterDirection.Input))
-            cmdSP_TB.Parameters.Add(GetDBParameter(cmdSP_TB, "@dblCurAdjAcNo", DbType.Int64, pdblCurAdjAcNo, ParameterDirection.Input))
-            cmdSP_TB.Parameters.Add(GetDBParameter(cmdSP_TB, "@CurrencyCode", DbType.String, pCurrencyCode, ParameterDirection.Input))
+            cmdSP_TB.Parameters.Add(GetDBParameter(cmdSP_TB, "@Date", System.Data.DbType.DateTime, pDate, ParameterDirection.Input))
+            cmdSP_TB.Parameters.Add(GetDBParameter(cmdSP_TB, "@BranchCode", System.Data.DbType.Int16, pBranchCode, ParameterDirection.Input))
+            cmdSP_TB.Parameters.Add(GetDBParameter(cmdSP_TB, "@dblCurrRate", System.Data.DbType.Decimal, pdblCurrRate, ParameterDirection.Input))
+            cmdSP_TB.Parameters.Add(GetDBParameter(cmdSP_TB, "@dblCurAdjAcNo", System.Data.DbType.Int64, pdblCurAdjAcNo, ParameterDirection.Input))
+            cmdSP_TB.Parameters.Add(GetDBParameter(cmdSP_TB, "@CurrencyCode", System.Data.DbType.String, pCurrencyCode, ParameterDirection.Input))
             ' Booleans are bound as Byte or Int16; only @blnLandscape goes as Boolean. Each DbType
             ' must match what the procedure accepts.
-            cmdSP_TB.Parameters.Add(GetDBParameter(cmdSP_TB, "@Consolidated", DbType.Byte, pConsolidated, ParameterDirection.Input))
-            cmdSP_TB.Parameters.Add(GetDBParameter(cmdSP_TB, "@ConsoleCurrency", DbType.String, pConsoleCurrency, ParameterDirection.Input))
-            cmdSP_TB.Parameters.Add(GetDBParameter(cmdSP_TB, "@FiguresIn", DbType.Int16, pFiguresIn, ParameterDirection.Input))
-            cmdSP_TB.Parameters.Add(GetDBParameter(cmdSP_TB, "@OffsiteBalance", DbType.Int16, pOffsiteBalance, ParameterDirection.Input))
-            cmdSP_TB.Parameters.Add(GetDBParameter(cmdSP_TB, "@blnLandscape", DbType.Boolean, blnLandscape, ParameterDirection.Input))
-            cmdSP_TB.Parameters.Add(GetDBParameter(cmdSP_TB, "@blnBalanceBeforePLInit", DbType.Byte, blnBalanceBeforePLInit, ParameterDirection.Input))
-            cmdSP_TB.Parameters.Add(GetDBParameter(cmdSP_TB, "@bTrialBalForAllBranches", DbType.Byte, bTrialBalForAllBranches, ParameterDirection.Input))
-            cmdSP_TB.Parameters.Add(GetDBParameter(cmdSP_TB, "@bInclExtensionCounter", DbType.Byte, bInclExtensionCounter, ParameterDirection.Input))
+            cmdSP_TB.Parameters.Add(GetDBParameter(cmdSP_TB, "@Consolidated", System.Data.DbType.Byte, pConsolidated, ParameterDirection.Input))
+            cmdSP_TB.Parameters.Add(GetDBParameter(cmdSP_TB, "@ConsoleCurrency", System.Data.DbType.String, pConsoleCurrency, ParameterDirection.Input))
+            cmdSP_TB.Parameters.Add(GetDBParameter(cmdSP_TB, "@FiguresIn", System.Data.DbType.Int16, pFiguresIn, ParameterDirection.Input))
+            cmdSP_TB.Parameters.Add(GetDBParameter(cmdSP_TB, "@OffsiteBalance", System.Data.DbType.Int16, pOffsiteBalance, ParameterDirection.Input))
+            cmdSP_TB.Parameters.Add(GetDBParameter(cmdSP_TB, "@blnLandscape", System.Data.DbType.Boolean, blnLandscape, ParameterDirection.Input))
+            cmdSP_TB.Parameters.Add(GetDBParameter(cmdSP_TB, "@blnBalanceBeforePLInit", System.Data.DbType.Byte, blnBalanceBeforePLInit, ParameterDirection.Input))
+            cmdSP_TB.Parameters.Add(GetDBParameter(cmdSP_TB, "@bTrialBalForAllBranches", System.Data.DbType.Byte, bTrialBalForAllBranches, ParameterDirection.Input))
+            cmdSP_TB.Parameters.Add(GetDBParameter(cmdSP_TB, "@bInclExtensionCounter", System.Data.DbType.Byte, bInclExtensionCounter, ParameterDirection.Input))
             daSP_TB = GetDataAdapter(cmdSP_TB)
 
             daSP_TB.Fill(dtSP_TB)
@@ -438,8 +438,8 @@ Partial Public Class dTrialBalance
             ' Expense sums are sign-flipped, so expense rows totalling -500 report as 500. When no
             ' row of a type exists, SUM yields NULL and that column comes back as DBNull.
             strQuery = "Select" _
-                                    & " (Select -1 * Sum(rbal + pclg) from " & strTempTable & " where BalancesheetType = '" & BalanceSheetType.Expence & "') Expence, " _
-                                    & " (Select Sum(rbal + pclg) from " & strTempTable & " where BalancesheetType = '" & BalanceSheetType.Income & "') Income "
+                                    & " (Select -1 * Sum(rbal + pclg) from " & strTempTable & " where BalancesheetType = '" & BalanceSheetEnum.Expenditure & "') Expence, " _
+                                    & " (Select Sum(rbal + pclg) from " & strTempTable & " where BalancesheetType = '" & BalanceSheetEnum.Income & "') Income "
 
             If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                 ' Oracle needs a FROM clause even for a select of scalar subqueries.

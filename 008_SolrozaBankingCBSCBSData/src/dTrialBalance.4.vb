@@ -8,7 +8,6 @@ Imports System.Transactions
 Imports System.Math
 Imports Solroza.Banking.CBS.Enums
 Imports iCBSData.ADOCommands
-Imports Solroza.Banking.CBS.Enums
 
 Partial Public Class dTrialBalance
     Inherits DataCommon
@@ -185,8 +184,8 @@ Partial Public Class dTrialBalance
                 ' LiabilityOrIncome) OrElse (P&L pass And AssetOrExpense). Those rows move a
                 ' negative rbal and every other row moves a positive one. An empty
                 ' BalanceSheetType gives Val 0.
-                If Not blnForPL And Val(objRow("BalanceSheetType").ToString) = Enums.GLBalanceSheetType.LiabilityOrIncome OrElse _
-                    blnForPL And Val(objRow("BalanceSheetType").ToString) = Enums.GLBalanceSheetType.AssetOrExpense Then
+                If Not blnForPL And Val(objRow("BalanceSheetType").ToString) = EnumClass.GLBalanceSheetType.LiabilityOrIncome OrElse _
+                    blnForPL And Val(objRow("BalanceSheetType").ToString) = EnumClass.GLBalanceSheetType.AssetOrExpense Then
                     If IIf(IsDBNull(objRow("rbal")), 0, objRow("rbal")) < 0 Then ' Liability type Acno // for Income-Expenses >0
                         decnetAmt = objRow("rbal") + objRow("pclg")
                         If objRow("ContraAcno") > 0 Then

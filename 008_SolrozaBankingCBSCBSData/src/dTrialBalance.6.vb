@@ -37,7 +37,7 @@ Partial Public Class dTrialBalance
             rsBalSheet = OpenDataTable("Select * from " & Me.strMainTable & " order by srno", Me.strMainTable, False)
 
             'Now Open Balance Sheet Groups here
-            rsTemp = OpenDataTable("select code from BalanceSheetGroupMst where BalancesheetType = " & enumLiabilitySide & " Order By IndexId", "BalanceSheetGroupMst", False)
+            rsTemp = OpenDataTable("select code from BalanceSheetGroupMst where BalancesheetType = " & BalanceSheetEnum.Liability & " Order By IndexId", "BalanceSheetGroupMst", False)
             ' Groups run in IndexId order. All per-group counters and heading markers are
             ' reset so nothing carries over from the previous group.
             For Each drGroup In rsTemp.Rows

@@ -76,7 +76,7 @@ Partial Public Class dTrialBalance
 
             ' Groups are reported in IndexId order. Each one gets its own heading, subgroups and a
             ' total row.
-            tempGroup = OpenDataTable("select code from BalanceSheetGroupMst where BalancesheetType = " & BalanceSheetType.Assets & " Order By IndexId", strTableName, False)
+            tempGroup = OpenDataTable("select code from BalanceSheetGroupMst where BalancesheetType = " & BalanceSheetEnum.Asset & " Order By IndexId", strTableName, False)
             For Each drBalGroupCode As DataRow In tempGroup.Rows
 
                 iTotalLine = 0

@@ -445,7 +445,7 @@ Public Class dTrnFixedDeposit
     ''' which monthly transaction table to read. The rows come back as a "^"/"|" string, or ""
     ''' when there are none.
     ''' </summary>
-    Public Function GetIntPaidDetailsForAcNoDate(ByVal pAcno As Double, ByVal pDepositNo As Short, ByVal pTrnDate) As String
+    Public Function GetIntPaidDetailsForAcNoDate(ByVal pAcno As Double, ByVal pDepositNo As Short, ByVal pTrnDate As Object) As String
         Dim sQuery As String
         Dim dt As DataTable
         Dim dblIntAcNo As Double
@@ -470,7 +470,7 @@ Public Class dTrnFixedDeposit
             End If
             sQuery = " Select AcNo,DepositNumber,TrnDate,Amount,Scrollid,Auto" & _
                 " from " & sMthlyTrnTable & " where AcNo = " & pAcno & " and DepositNumber = " & pDepositNo & " and TrnDate = '" & GetDateStringForSQL(pTrnDate, False) & "'" & _
-                " and Type = 26 and CrDr = " & enumDrCrType.Credit
+                " and Type = 26 and CrDr = " & CrDrEnum.Credit
             dt = OpenDataTable(sQuery, TableName, True)
             If dt Is Nothing Then
                 Return ""
@@ -499,7 +499,7 @@ Public Class dTrnFixedDeposit
             sTrnTable = ""
             sTrnTable = GetMthlyTrnForDate(pTrnDate)
             sQuery = " Select AcNo,DepositNumber,TrnDate,Amount,CrDr,ScrollId from " & sTrnTable & " where TrnDate = '" & GetDateStringForSQL(CDate(pTrnDate), False) & "'" & _
-                " and CrDr = " & enumDrCrType.Credit & " and ScrollId = " & pScrollId
+                " and CrDr = " & CrDrEnum.Credit & " and ScrollId = " & pScrollId
 
             dt = OpenDataTable(sQuery, TableName, True)
             GetIntPaidDtlsForAcNoDt = dt
@@ -522,7 +522,7 @@ Public Class dTrnFixedDeposit
             sTrnTable = ""
             sTrnTable = GetMthlyTrnForDate(pTrnDate)
             sQuery = " Select AcNo,DepositNumber,TrnDate,Amount,CrDr from " & sTrnTable & " where TrnDate = '" & GetDateStringForSQL(CDate(pTrnDate), False) & "'" & _
-            " and Amount =  " & pAmount & " and CrDr = " & enumDrCrType.Debit & " and ScrollId = " & pScrollId
+            " and Amount =  " & pAmount & " and CrDr = " & CrDrEnum.Debit & " and ScrollId = " & pScrollId
 
             dt = OpenDataTable(sQuery, TableName, True)
             GetFDIntCrToAcNo = dt

@@ -248,9 +248,9 @@ Public Class dTrnNormalAscii
                                        dblPrimAcno & " AND " & GetIsNullForSQL() & "(T.InValid,0) = " & intValidInd
                 If blnIsPrimaryAc Then sQuery = sQuery & " AND T.Acno=" & dblPrimAcno
                 If iCrDrInd = 1 Then
-                    sQuery = sQuery & " AND T.CrDr=" & EnumScroll.DR
+                    sQuery = sQuery & " AND T.CrDr=" & CrDrEnum.Debit
                 ElseIf iCrDrInd = 2 Then
-                    sQuery = sQuery & " AND T.CrDr=" & EnumScroll.CR
+                    sQuery = sQuery & " AND T.CrDr=" & CrDrEnum.Credit
                 End If
                 sQuery = sQuery & " ORDER BY T.BatchSrNo"
                 dtTemp = OpenDataTable(sQuery, TableName)

@@ -98,19 +98,19 @@ Public Class docc
                 Case Enums.EnumClass.EnOCCOperationType.PurShaserAuthoris
 
                     sSqlStr = sSqlStr & " entryauthorised = " & vcSTATUSENTRYAUTHORISE & " and despatched <> " & vcYesFlag & _
-                         " and(" & " BaseType = " & BillType.Outward & " or BaseType = " & BillType.Purchased & " )" & _
+                         " and(" & " BaseType = " & BaseBillType.Outward & " or BaseType = " & BaseBillType.Purchased & " )" & _
                          " and status <> " & vcStatusCancel & " and status <> " & vcStatusCancel
 
                 Case Enums.EnumClass.EnOCCOperationType.Despatch
 
                     sSqlStr = sSqlStr & " despatched = " & vcYesFlag & _
-                        " and(" & " BaseType = " & BillType.Outward & " or BaseType = " & BillType.Purchased & " )" & _
+                        " and(" & " BaseType = " & BaseBillType.Outward & " or BaseType = " & BaseBillType.Purchased & " )" & _
                         " and status <> " & vcStatusCancel & " and status <> " & vcStatusCancel & " and received <> " & vcyesFlag
 
                 Case Enums.EnumClass.EnOCCOperationType.Receiving
 
                     sSqlStr = sSqlStr & " received = " & vcYesFlag & _
-                        " and(" & " BaseType = " & BillType.Outward & " or BaseType = " & BillType.Purchased & " )" & _
+                        " and(" & " BaseType = " & BaseBillType.Outward & " or BaseType = " & BaseBillType.Purchased & " )" & _
                         " and status <> " & vcStatusCancel & " and status <> " & vcStatusCancel & " and receiveauthorise <> " & vcyesFlag
 
                 Case Enums.EnumClass.EnOCCOperationType.ReceiveAuthoris
