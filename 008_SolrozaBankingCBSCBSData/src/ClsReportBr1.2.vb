@@ -82,10 +82,10 @@ Partial Public Class ClsReportBr1
                             ' gives International wording.
                             If ConfigurationManager.AppSettings("IndianAmountFormat") = 1 Then
                                 CType(.ReportDefinition.Areas("Area1").Sections(0).ReportObjects("Rupees"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = _
-                                        New clsFunctions().AmountToWords(Abs(CurrOpenBal), 0, 0, clsFunctions.AmountToWordFormatTypeEnum.Indian, "", "", CurrCodePosEnum.Before, True, "en")
+                                        New clsFunctions().AmountToWords(Abs(CurrOpenBal), 0, 0, clsFunctions.AmountToWordFormatTypeEnum.Indian, "", "", clsFunctions.CurrCodePosEnum.Before, True, "en")
                             Else
                                 CType(.ReportDefinition.Areas("Area1").Sections(0).ReportObjects("Rupees"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = _
-                                        New clsFunctions().AmountToWords(Abs(CurrOpenBal), 0, 0, clsFunctions.AmountToWordFormatTypeEnum.International, "", "", CurrCodePosEnum.Before, True, "en")
+                                        New clsFunctions().AmountToWords(Abs(CurrOpenBal), 0, 0, clsFunctions.AmountToWordFormatTypeEnum.International, "", "", clsFunctions.CurrCodePosEnum.Before, True, "en")
                             End If
 
                             'Regional Date
@@ -142,7 +142,7 @@ Partial Public Class ClsReportBr1
                             CType(.ReportDefinition.Areas("Area1").Sections(0).ReportObjects("Text28"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = CDbl(Abs(cOpBal - cCrCash + cDrCash) + cDrCash).ToString("##########0.00")
 
                             CType(.ReportDefinition.Areas("Area1").Sections(0).ReportObjects("Rupees"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = _
-                                    New clsFunctions().AmountToWords(CurrOpenBal, 0, 0, clsFunctions.AmountToWordFormatTypeEnum.International, "", "", CurrCodePosEnum.Before, True, "en")
+                                    New clsFunctions().AmountToWords(CurrOpenBal, 0, 0, clsFunctions.AmountToWordFormatTypeEnum.International, "", "", clsFunctions.CurrCodePosEnum.Before, True, "en")
 
                             If WorkDate = mWorkingDate Then
                                 CType(.ReportDefinition.Areas("Area1").Sections(0).ReportObjects("Text16"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Clean Cash Book/DayBook As On " & mWorkingDate.ToString("dd/MMM/yyyy") & " For " & strCurrency & " Currency"
@@ -212,7 +212,7 @@ Partial Public Class ClsReportBr1
                             ' single-branch path passes its absolute value instead. Wording is
                             ' always International, whatever IndianAmountFormat holds.
                             CType(.ReportDefinition.Areas("Area1").Sections(0).ReportObjects("Rupees"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = _
-                                    New clsFunctions().AmountToWords(CurrOpenBal, 0, 0, clsFunctions.AmountToWordFormatTypeEnum.International, "", "", CurrCodePosEnum.Before, True, "en")
+                                    New clsFunctions().AmountToWords(CurrOpenBal, 0, 0, clsFunctions.AmountToWordFormatTypeEnum.International, "", "", clsFunctions.CurrCodePosEnum.Before, True, "en")
 
                             'Regional Date
                             If showsecondDate And objCall.mByteReportType <> 2 Then
@@ -262,7 +262,7 @@ Partial Public Class ClsReportBr1
                             CType(.ReportDefinition.Areas("Area1").Sections(0).ReportObjects("Text28"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = CDbl(Abs(cOpBal - cCrCash + cDrCash) + cDrCash).ToString("##########0.00")
 
                             CType(.ReportDefinition.Areas("Area1").Sections(0).ReportObjects("Rupees"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = _
-                                New clsFunctions().AmountToWords(CurrOpenBal, 0, 0, clsFunctions.AmountToWordFormatTypeEnum.International, "", "", CurrCodePosEnum.Before, True, "en")
+                                New clsFunctions().AmountToWords(CurrOpenBal, 0, 0, clsFunctions.AmountToWordFormatTypeEnum.International, "", "", clsFunctions.CurrCodePosEnum.Before, True, "en")
 
                             If WorkDate = mWorkingDate Then
                                 ' This title contains two spaces after "Clean", unlike the

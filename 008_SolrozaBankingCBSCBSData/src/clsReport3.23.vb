@@ -8,8 +8,6 @@ Imports Solroza.Banking.CBS.Data
 #End If
 Partial Public Class clsReport3
     Inherits clsCommon
-    Public g_modName As String
-    Dim gStrRepHeader As String
 #If DOTNET Then
     ''' <summary>
     ''' reportSelection 1 lists each account with its customer type, and 2 lists totals per product.

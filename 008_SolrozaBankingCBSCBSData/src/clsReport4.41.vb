@@ -17,9 +17,7 @@ Imports System.Transactions
 Partial Public Class clsReport4
 #If Not REMOTING Then
     Inherits clsCommon
-    Public g_modName As String
 #End If
-    Dim gStrRepHeader As String
 
     Public Function GetPeriodWiseSanctionRep(ByRef blnData As Boolean, ByVal pFAcType As Integer, ByVal pTAcType As Integer, ByVal pFDate As Object, ByVal PTDate As Object, ByVal pFAcno As Double, ByVal pTAcno As Double, ByVal mworkingdate As DateTime, ByVal mbranchcode As Short, ByVal userid As String, ByVal terminalid As Integer, ByVal pFSecurityNature As Integer, ByVal pTSecurityNature As Integer) As Engine.ReportDocument
         Dim strSql As String = Nothing

@@ -174,7 +174,7 @@ Partial Public Class clsReport4
             If rptObj.GetReport(mRptID, Enums.EnumClass.RptFileTypeEnum.CRYSTAL_REPORT, True) = True Then
                 Dim objClsFuncs As New clsFunctions
                 ' The amount in words comes from the first row only.
-                AmtInWord = objClsFuncs.AmountToWords(rstData.Rows(0)!Amount, 0, 0, clsFunctions.AmountToWordFormatTypeEnum.DispCurrCode, "", "", clsFunctions.CurrCodePosEnum.Prefix, True, "en")
+                AmtInWord = objClsFuncs.AmountToWords(rstData.Rows(0)!Amount, 0, 0, clsFunctions.AmountToWordFormatTypeEnum.DispCurrCode, "", "", clsFunctions.CurrCodePosEnum.Before, True, "en")
 
                 CType(rptObj.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtBnkName"), TextObject).Text = gStrRepHeader
                 CType(rptObj.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtUseID"), TextObject).Text = userid & " / " & terminalid
