@@ -51,13 +51,13 @@ Partial Public Class ClsReport2
                 Else
 
                     ReDim params(4)
-                    params(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                    params(1) = GetDBParameterWithoutCMD("@mWorkingDate", DbType.DateTime, mWorkingDate, ParameterDirection.Input)
-                    params(2) = GetDBParameterWithoutCMD("@mExpDate ", DbType.DateTime, mExpDate, ParameterDirection.Input)
-                    params(3) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
+                    params(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                    params(1) = GetDBParameterWithoutCMD("@mWorkingDate", System.Data.DbType.DateTime, mWorkingDate, ParameterDirection.Input)
+                    params(2) = GetDBParameterWithoutCMD("@mExpDate ", System.Data.DbType.DateTime, mExpDate, ParameterDirection.Input)
+                    params(3) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                     ' The SQL Server call carries the procedure's return value as a parameter of
                     ' its own, so the array is sized for five entries.
-                    params(4) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                    params(4) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
                     dtReport = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPDepositOpened", params, False, 0, True)
                     params = Nothing
                 End If
@@ -81,10 +81,10 @@ Partial Public Class ClsReport2
                         dtJtNames = OpenDataTableWithSP_Oracle("LANVOVEX_REPEXCPDEPOSITOPENEDSUB", cmdOracle, 0)
                     Else
                         ReDim params(3)
-                        params(0) = GetDBParameterWithoutCMD("@SubCode", DbType.Int32, 1, ParameterDirection.Input)
-                        params(1) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
-                        params(2) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        params(3) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        params(0) = GetDBParameterWithoutCMD("@SubCode", System.Data.DbType.Int32, 1, ParameterDirection.Input)
+                        params(1) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        params(2) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        params(3) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                         dtJtNames = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPDepositOpenedSub", params, False, 0, True)
                         params = Nothing
                     End If
@@ -98,10 +98,10 @@ Partial Public Class ClsReport2
                         dtGuardian = OpenDataTableWithSP_Oracle("LANVOVEX_REPEXCPDEPOSITOPENEDSUB", cmdOracle, 0)
                     Else
                         ReDim params(3)
-                        params(0) = GetDBParameterWithoutCMD("@SubCode", DbType.Int32, 2, ParameterDirection.Input)
-                        params(1) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
-                        params(2) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        params(3) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        params(0) = GetDBParameterWithoutCMD("@SubCode", System.Data.DbType.Int32, 2, ParameterDirection.Input)
+                        params(1) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        params(2) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        params(3) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                         dtGuardian = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPDepositOpenedSub", params, False, 0, True)
                         params = Nothing
                     End If
@@ -115,10 +115,10 @@ Partial Public Class ClsReport2
                         dtRemarks = OpenDataTableWithSP_Oracle("LANVOVEX_REPEXCPDEPOSITOPENEDSUB", cmdOracle, 0)
                     Else
                         ReDim params(3)
-                        params(0) = GetDBParameterWithoutCMD("@SubCode", DbType.Int32, 3, ParameterDirection.Input)
-                        params(1) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
-                        params(2) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        params(3) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        params(0) = GetDBParameterWithoutCMD("@SubCode", System.Data.DbType.Int32, 3, ParameterDirection.Input)
+                        params(1) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        params(2) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        params(3) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                         dtRemarks = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPDepositOpenedSub", params, False, 0, True)
                         params = Nothing
                     End If
@@ -132,10 +132,10 @@ Partial Public Class ClsReport2
                         dtNoms = OpenDataTableWithSP_Oracle("LANVOVEX_REPEXCPDEPOSITOPENEDSUB", cmdOracle, 0)
                     Else
                         ReDim params(3)
-                        params(0) = GetDBParameterWithoutCMD("@SubCode", DbType.Int32, 4, ParameterDirection.Input)
-                        params(1) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
-                        params(2) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        params(3) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        params(0) = GetDBParameterWithoutCMD("@SubCode", System.Data.DbType.Int32, 4, ParameterDirection.Input)
+                        params(1) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        params(2) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        params(3) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                         dtNoms = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPDepositOpenedSub", params, False, 0, True)
                         params = Nothing
                     End If

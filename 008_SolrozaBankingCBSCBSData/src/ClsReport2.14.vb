@@ -158,11 +158,11 @@ Partial Public Class ClsReport2
                         ' raising this bound by one.
                         ReDim SpParam(4)
 
-                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        SpParam(1) = GetDBParameterWithoutCMD("@WorkingDate", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                        SpParam(2) = GetDBParameterWithoutCMD("@TableName ", DbType.String, dtsrting, ParameterDirection.Input)
-                        SpParam(3) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        SpParam(4) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        SpParam(1) = GetDBParameterWithoutCMD("@WorkingDate", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                        SpParam(2) = GetDBParameterWithoutCMD("@TableName ", System.Data.DbType.String, dtsrting, ParameterDirection.Input)
+                        SpParam(3) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        SpParam(4) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
 
                         dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPWITHBYLOOSECHEQUE", SpParam, False, 0, True)
@@ -214,12 +214,12 @@ Partial Public Class ClsReport2
                     ElseIf Me.DBtype = DataBaseTypeEnum.sqlserver Then
                         ReDim SpParam(5)
                         'SP Name: LANVOVEX_REPEXCPTrnPassUnderDiscretion 
-                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        SpParam(1) = GetDBParameterWithoutCMD("@TrnDate", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                        SpParam(2) = GetDBParameterWithoutCMD("@TableName", DbType.String, dtsrting, ParameterDirection.Input)
-                        SpParam(3) = GetDBParameterWithoutCMD("@strDPChkCond", DbType.String, strDPRenewalCond, ParameterDirection.Input) '10-mar-2015
-                        SpParam(4) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        SpParam(5) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        SpParam(1) = GetDBParameterWithoutCMD("@TrnDate", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                        SpParam(2) = GetDBParameterWithoutCMD("@TableName", System.Data.DbType.String, dtsrting, ParameterDirection.Input)
+                        SpParam(3) = GetDBParameterWithoutCMD("@strDPChkCond", System.Data.DbType.String, strDPRenewalCond, ParameterDirection.Input) '10-mar-2015
+                        SpParam(4) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        SpParam(5) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
                         dssharetransactions = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPTrnPassUnderDiscretion", SpParam, False, 0, True)
 
@@ -260,10 +260,10 @@ Partial Public Class ClsReport2
                     Else
 
                         ReDim SpParam(3)
-                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        SpParam(1) = GetDBParameterWithoutCMD("@TrnDate", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                        SpParam(2) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        SpParam(3) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        SpParam(1) = GetDBParameterWithoutCMD("@TrnDate", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                        SpParam(2) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        SpParam(3) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
                         dssharetransactions = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPACCOUNTCLOSED", SpParam, False, 0, True)
 
@@ -312,12 +312,12 @@ Partial Public Class ClsReport2
                     Else
 
                         ReDim SpParam(5)
-                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        SpParam(1) = GetDBParameterWithoutCMD("@WorkingDate", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                        SpParam(2) = GetDBParameterWithoutCMD("@ShowSecondDate ", DbType.Int16, ShowSecondDate, ParameterDirection.Input)
-                        SpParam(3) = GetDBParameterWithoutCMD("@ByteReportType ", DbType.Int16, objReportExcep.mByteReportType, ParameterDirection.Input)
-                        SpParam(4) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        SpParam(5) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        SpParam(1) = GetDBParameterWithoutCMD("@WorkingDate", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                        SpParam(2) = GetDBParameterWithoutCMD("@ShowSecondDate ", System.Data.DbType.Int16, ShowSecondDate, ParameterDirection.Input)
+                        SpParam(3) = GetDBParameterWithoutCMD("@ByteReportType ", System.Data.DbType.Int16, objReportExcep.mByteReportType, ParameterDirection.Input)
+                        SpParam(4) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        SpParam(5) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
                         dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPPAYMENTINSTRECV", SpParam, False, 0, True)
 
@@ -370,25 +370,25 @@ Partial Public Class ClsReport2
                         If mIstodateForMinor = True Then
 
                             ReDim SpParam(4)
-                            SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                            SpParam(1) = GetDBParameterWithoutCMD("@WorkingDate", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                            SpParam(2) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                            SpParam(3) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                            SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                            SpParam(1) = GetDBParameterWithoutCMD("@WorkingDate", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                            SpParam(2) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                            SpParam(3) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
                             ' @ToDate sits after @ReturnVal in the array. The array holds five
                             ' slots, 0 to 4.
-                            SpParam(4) = GetDBParameterWithoutCMD("@ToDate", DbType.DateTime, pMinorToDate, ParameterDirection.Input)
+                            SpParam(4) = GetDBParameterWithoutCMD("@ToDate", System.Data.DbType.DateTime, pMinorToDate, ParameterDirection.Input)
 
                             dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPMINOTATTNMAJORNEW", SpParam, False, 0, True)
 
                         Else
 
                             ReDim SpParam(3)
-                            SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
+                            SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
 
-                            SpParam(1) = GetDBParameterWithoutCMD("@WorkingDate", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                            SpParam(1) = GetDBParameterWithoutCMD("@WorkingDate", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
 
-                            SpParam(2) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                            SpParam(3) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                            SpParam(2) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                            SpParam(3) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
                             dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPMINOTATTNMAJOR", SpParam, False, 0, True)
                         End If
@@ -431,13 +431,13 @@ Partial Public Class ClsReport2
 
                         ReDim SpParam(6)
 
-                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        SpParam(1) = GetDBParameterWithoutCMD("@TrnDate", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                        SpParam(2) = GetDBParameterWithoutCMD("@TableName", DbType.String, dtsrting, ParameterDirection.Input)
-                        SpParam(3) = GetDBParameterWithoutCMD("@ShowSecondDate", DbType.Int32, IIf(mShowSecondDate = True, 1, 0), ParameterDirection.Input)
-                        SpParam(4) = GetDBParameterWithoutCMD("@ByteReportType", DbType.Int32, objReportExcep.mByteReportType, ParameterDirection.Input)
-                        SpParam(5) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        SpParam(6) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        SpParam(1) = GetDBParameterWithoutCMD("@TrnDate", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                        SpParam(2) = GetDBParameterWithoutCMD("@TableName", System.Data.DbType.String, dtsrting, ParameterDirection.Input)
+                        SpParam(3) = GetDBParameterWithoutCMD("@ShowSecondDate", System.Data.DbType.Int32, IIf(mShowSecondDate = True, 1, 0), ParameterDirection.Input)
+                        SpParam(4) = GetDBParameterWithoutCMD("@ByteReportType", System.Data.DbType.Int32, objReportExcep.mByteReportType, ParameterDirection.Input)
+                        SpParam(5) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        SpParam(6) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
                         ' The two databases use different procedure names here, as in several
                         ' other cases. Keep each pair in step when one is changed.
@@ -484,10 +484,10 @@ Partial Public Class ClsReport2
 
                         ReDim SpParam(3)
                         'SP Name: LANVOVEX_REPEXCPCUSTINFOCHG
-                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        SpParam(1) = GetDBParameterWithoutCMD("@WorkingDate", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                        SpParam(2) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        SpParam(3) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        SpParam(1) = GetDBParameterWithoutCMD("@WorkingDate", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                        SpParam(2) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        SpParam(3) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
                         dssharetransactions = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPCUSTINFOCHG", SpParam, False, 0, True)
 
@@ -539,11 +539,11 @@ Partial Public Class ClsReport2
                     Else
                         ReDim SpParam(4)
 
-                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        SpParam(1) = GetDBParameterWithoutCMD("@sLang", DbType.String, strlang, ParameterDirection.Input)
-                        SpParam(2) = GetDBParameterWithoutCMD("@TrnDate", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                        SpParam(3) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        SpParam(4) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        SpParam(1) = GetDBParameterWithoutCMD("@sLang", System.Data.DbType.String, strlang, ParameterDirection.Input)
+                        SpParam(2) = GetDBParameterWithoutCMD("@TrnDate", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                        SpParam(3) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        SpParam(4) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
                         dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPLimitDocumentRenewalDue", SpParam, False, 0, True)
 
@@ -576,10 +576,10 @@ Partial Public Class ClsReport2
                     Else
 
                         ReDim SpParam(3)
-                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        SpParam(1) = GetDBParameterWithoutCMD("@TrnDate", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                        SpParam(2) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        SpParam(3) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        SpParam(1) = GetDBParameterWithoutCMD("@TrnDate", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                        SpParam(2) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        SpParam(3) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
                         dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPAccountsInformationChange", SpParam, False, 0, True)
 
@@ -638,13 +638,13 @@ Partial Public Class ClsReport2
 
                     Else 'for sql server
                         ReDim SpParam(6)
-                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        SpParam(1) = GetDBParameterWithoutCMD("@WorkingDate", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                        SpParam(2) = GetDBParameterWithoutCMD("@ShowSecondDate ", DbType.Int16, ShowSecondDate, ParameterDirection.Input)
-                        SpParam(3) = GetDBParameterWithoutCMD("@ByteReportType ", DbType.Int16, objReportExcep.mByteReportType, ParameterDirection.Input)
-                        SpParam(4) = GetDBParameterWithoutCMD("@StopPayReversalChg", DbType.Int16, StopPayReversalChg, ParameterDirection.Input)
-                        SpParam(5) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        SpParam(6) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        SpParam(1) = GetDBParameterWithoutCMD("@WorkingDate", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                        SpParam(2) = GetDBParameterWithoutCMD("@ShowSecondDate ", System.Data.DbType.Int16, ShowSecondDate, ParameterDirection.Input)
+                        SpParam(3) = GetDBParameterWithoutCMD("@ByteReportType ", System.Data.DbType.Int16, objReportExcep.mByteReportType, ParameterDirection.Input)
+                        SpParam(4) = GetDBParameterWithoutCMD("@StopPayReversalChg", System.Data.DbType.Int16, StopPayReversalChg, ParameterDirection.Input)
+                        SpParam(5) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        SpParam(6) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
                         dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPPAYMENTREVERSAL", SpParam, False, 0, True)
 
@@ -695,12 +695,12 @@ Partial Public Class ClsReport2
                     Else ' for sqlserver
                         ReDim SpParam(5)
 
-                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        SpParam(1) = GetDBParameterWithoutCMD("@WorkingDate", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                        SpParam(2) = GetDBParameterWithoutCMD("@ShowSecondDate", DbType.Int16, ShowSecondDate, ParameterDirection.Input)
-                        SpParam(3) = GetDBParameterWithoutCMD("@ByteReportType", DbType.Int16, objReportExcep.mByteReportType, ParameterDirection.Input)
-                        SpParam(4) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        SpParam(5) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        SpParam(1) = GetDBParameterWithoutCMD("@WorkingDate", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                        SpParam(2) = GetDBParameterWithoutCMD("@ShowSecondDate", System.Data.DbType.Int16, ShowSecondDate, ParameterDirection.Input)
+                        SpParam(3) = GetDBParameterWithoutCMD("@ByteReportType", System.Data.DbType.Int16, objReportExcep.mByteReportType, ParameterDirection.Input)
+                        SpParam(4) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        SpParam(5) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
                         dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPUNEXECUTE", SpParam, False, 0, True)
 
@@ -757,13 +757,13 @@ Partial Public Class ClsReport2
                         dssharetransactions = OpenDataTableWithSP_Oracle("LANVOVEX_REPEXCPNewAcHavingOvLmTrn", oraReportCmd, 0)
                     Else ' for sqlserver
                         ReDim SpParam(6)
-                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        SpParam(1) = GetDBParameterWithoutCMD("@TrnDate", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                        SpParam(2) = GetDBParameterWithoutCMD("@TableName", DbType.String, dtsrting, ParameterDirection.Input)
-                        SpParam(3) = GetDBParameterWithoutCMD("@ShowSecondDate", DbType.Int32, IIf(mShowSecondDate = True, 1, 0), ParameterDirection.Input)
-                        SpParam(4) = GetDBParameterWithoutCMD("@ByteReportType", DbType.Int32, objReportExcep.mByteReportType, ParameterDirection.Input)
-                        SpParam(5) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        SpParam(6) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        SpParam(1) = GetDBParameterWithoutCMD("@TrnDate", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                        SpParam(2) = GetDBParameterWithoutCMD("@TableName", System.Data.DbType.String, dtsrting, ParameterDirection.Input)
+                        SpParam(3) = GetDBParameterWithoutCMD("@ShowSecondDate", System.Data.DbType.Int32, IIf(mShowSecondDate = True, 1, 0), ParameterDirection.Input)
+                        SpParam(4) = GetDBParameterWithoutCMD("@ByteReportType", System.Data.DbType.Int32, objReportExcep.mByteReportType, ParameterDirection.Input)
+                        SpParam(5) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        SpParam(6) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
                         dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPNewAcHavingOverLimitTrn", SpParam, False, 0, True)
 
@@ -802,12 +802,12 @@ Partial Public Class ClsReport2
                         dssharetransactions = OpenDataTableWithSP_Oracle("LANVOVEX_REPEXCPACREACINSTBYACHLD", oraReportCmd, 0)
                     Else ' for sqlserver
                         ReDim SpParam(5)
-                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        SpParam(1) = GetDBParameterWithoutCMD("@WorkingDate", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                        SpParam(2) = GetDBParameterWithoutCMD("@ShowSecondDate ", DbType.Int16, ShowSecondDate, ParameterDirection.Input)
-                        SpParam(3) = GetDBParameterWithoutCMD("@ByteReportType ", DbType.Int16, objReportExcep.mByteReportType, ParameterDirection.Input)
-                        SpParam(4) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        SpParam(5) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        SpParam(1) = GetDBParameterWithoutCMD("@WorkingDate", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                        SpParam(2) = GetDBParameterWithoutCMD("@ShowSecondDate ", System.Data.DbType.Int16, ShowSecondDate, ParameterDirection.Input)
+                        SpParam(3) = GetDBParameterWithoutCMD("@ByteReportType ", System.Data.DbType.Int16, objReportExcep.mByteReportType, ParameterDirection.Input)
+                        SpParam(4) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        SpParam(5) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
                         dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPACREACINSTBYACHOLDER", SpParam, False, 0, True)
 
@@ -850,14 +850,14 @@ Partial Public Class ClsReport2
                     Else ' for sqlserver
                         ReDim SpParam(7)
 
-                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        SpParam(1) = GetDBParameterWithoutCMD("@TrnDate", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                        SpParam(2) = GetDBParameterWithoutCMD("@WorkingDate", DbType.DateTime, mWorkingDate, ParameterDirection.Input) 'For Archive
-                        SpParam(3) = GetDBParameterWithoutCMD("@TableName", DbType.String, dtsrting, ParameterDirection.Input)
-                        SpParam(4) = GetDBParameterWithoutCMD("@ShowSecondDate", DbType.Int32, IIf(mShowSecondDate = True, 1, 0), ParameterDirection.Input)
-                        SpParam(5) = GetDBParameterWithoutCMD("@ByteReportType", DbType.Int32, objReportExcep.mByteReportType, ParameterDirection.Input)
-                        SpParam(6) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        SpParam(7) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        SpParam(1) = GetDBParameterWithoutCMD("@TrnDate", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                        SpParam(2) = GetDBParameterWithoutCMD("@WorkingDate", System.Data.DbType.DateTime, mWorkingDate, ParameterDirection.Input) 'For Archive
+                        SpParam(3) = GetDBParameterWithoutCMD("@TableName", System.Data.DbType.String, dtsrting, ParameterDirection.Input)
+                        SpParam(4) = GetDBParameterWithoutCMD("@ShowSecondDate", System.Data.DbType.Int32, IIf(mShowSecondDate = True, 1, 0), ParameterDirection.Input)
+                        SpParam(5) = GetDBParameterWithoutCMD("@ByteReportType", System.Data.DbType.Int32, objReportExcep.mByteReportType, ParameterDirection.Input)
+                        SpParam(6) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        SpParam(7) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
                         dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPAllTypeOfCharges", SpParam, False, 0, True)
 
@@ -888,10 +888,10 @@ Partial Public Class ClsReport2
 
                     ElseIf Me.DBtype = DataBaseTypeEnum.sqlserver Then
                         ReDim SpParam(3)
-                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        SpParam(1) = GetDBParameterWithoutCMD("@WorkingDate", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                        SpParam(2) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        SpParam(3) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        SpParam(1) = GetDBParameterWithoutCMD("@WorkingDate", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                        SpParam(2) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        SpParam(3) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
                         ' The SQL Server procedure name is longer than the Oracle one; keep both
                         ' in step.
@@ -927,10 +927,10 @@ Partial Public Class ClsReport2
 
                     ElseIf Me.DBtype = DataBaseTypeEnum.sqlserver Then
                         ReDim SpParam(3)
-                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        SpParam(1) = GetDBParameterWithoutCMD("@TrnDate", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                        SpParam(2) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        SpParam(3) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        SpParam(1) = GetDBParameterWithoutCMD("@TrnDate", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                        SpParam(2) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        SpParam(3) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
                         dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPSecondOrJointNameAdded", SpParam, False, 0, True)
 
@@ -977,10 +977,10 @@ Partial Public Class ClsReport2
 
                     ElseIf Me.DBtype = DataBaseTypeEnum.sqlserver Then
                         ReDim SpParam(3)
-                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        SpParam(1) = GetDBParameterWithoutCMD("@CondParam ", DbType.String, strDPRenewalCond_15, ParameterDirection.Input)
-                        SpParam(2) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        SpParam(3) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        SpParam(1) = GetDBParameterWithoutCMD("@CondParam ", System.Data.DbType.String, strDPRenewalCond_15, ParameterDirection.Input)
+                        SpParam(2) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        SpParam(3) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
                         dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPTEMPODDTEXP", SpParam, False, 0, True)
 
@@ -1021,12 +1021,12 @@ Partial Public Class ClsReport2
                     Else  ' for sqlserver
                         ReDim SpParam(5)
 
-                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        SpParam(1) = GetDBParameterWithoutCMD("@WorkingDate", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                        SpParam(2) = GetDBParameterWithoutCMD("@CondParam ", DbType.String, strSqlAirTravel, ParameterDirection.Input)
-                        SpParam(3) = GetDBParameterWithoutCMD("@LangID", DbType.String, strLangid, ParameterDirection.Input)
-                        SpParam(4) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        SpParam(5) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        SpParam(1) = GetDBParameterWithoutCMD("@WorkingDate", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                        SpParam(2) = GetDBParameterWithoutCMD("@CondParam ", System.Data.DbType.String, strSqlAirTravel, ParameterDirection.Input)
+                        SpParam(3) = GetDBParameterWithoutCMD("@LangID", System.Data.DbType.String, strLangid, ParameterDirection.Input)
+                        SpParam(4) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        SpParam(5) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
                         dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPINSURANCEDUEDT", SpParam, False, 0, True)
 
@@ -1059,11 +1059,11 @@ Partial Public Class ClsReport2
                     Else ' for sqlserver
 
                         ReDim SpParam(4)
-                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        SpParam(1) = GetDBParameterWithoutCMD("@WorkingDate", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                        SpParam(2) = GetDBParameterWithoutCMD("@CondParam ", DbType.String, strDPRenewalCond10, ParameterDirection.Input)
-                        SpParam(3) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        SpParam(4) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        SpParam(1) = GetDBParameterWithoutCMD("@WorkingDate", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                        SpParam(2) = GetDBParameterWithoutCMD("@CondParam ", System.Data.DbType.String, strDPRenewalCond10, ParameterDirection.Input)
+                        SpParam(3) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        SpParam(4) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
                         dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPINSPDUEREVOFSTOCK", SpParam, False, 0, True)
 
@@ -1095,11 +1095,11 @@ Partial Public Class ClsReport2
                         dssharetransactions = OpenDataTableWithSP_Oracle("LANVOVEX_REPEXCPTransactionInNpaAc", oraReportCmd, 0)
                     ElseIf Me.DBtype = DataBaseTypeEnum.sqlserver Then
                         ReDim SpParam(4)
-                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        SpParam(1) = GetDBParameterWithoutCMD("@TrnDate", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                        SpParam(2) = GetDBParameterWithoutCMD("@TableName ", DbType.String, dtsrting, ParameterDirection.Input)
-                        SpParam(3) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        SpParam(4) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        SpParam(1) = GetDBParameterWithoutCMD("@TrnDate", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                        SpParam(2) = GetDBParameterWithoutCMD("@TableName ", System.Data.DbType.String, dtsrting, ParameterDirection.Input)
+                        SpParam(3) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        SpParam(4) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
                         dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPTransactionInNpaAc", SpParam, False, 0, True)
 
@@ -1130,10 +1130,10 @@ Partial Public Class ClsReport2
                     Else ' for sqlserver
                         ReDim SpParam(3)
 
-                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        SpParam(1) = GetDBParameterWithoutCMD("@WorkingDate", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                        SpParam(2) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        SpParam(3) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        SpParam(1) = GetDBParameterWithoutCMD("@WorkingDate", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                        SpParam(2) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        SpParam(3) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
                         dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPCUSTLNKACHVNPA", SpParam, False, 0, True)
 
@@ -1175,12 +1175,12 @@ Partial Public Class ClsReport2
 
                     Else ' for sqlserver
                         ReDim SpParam(5)
-                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        SpParam(1) = GetDBParameterWithoutCMD("@TrnDate", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                        SpParam(2) = GetDBParameterWithoutCMD("@WorkingDate", DbType.DateTime, mWorkingDate, ParameterDirection.Input) 'for archive
-                        SpParam(3) = GetDBParameterWithoutCMD("@TableName ", DbType.String, dtsrting, ParameterDirection.Input)
-                        SpParam(4) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        SpParam(5) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        SpParam(1) = GetDBParameterWithoutCMD("@TrnDate", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                        SpParam(2) = GetDBParameterWithoutCMD("@WorkingDate", System.Data.DbType.DateTime, mWorkingDate, ParameterDirection.Input) 'for archive
+                        SpParam(3) = GetDBParameterWithoutCMD("@TableName ", System.Data.DbType.String, dtsrting, ParameterDirection.Input)
+                        SpParam(4) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        SpParam(5) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
                         dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPOtherBranchTransaction", SpParam, False, 0, True)
 
@@ -1214,11 +1214,11 @@ Partial Public Class ClsReport2
                     Else ' for sqlserver
                         ReDim SpParam(4)
 
-                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        SpParam(1) = GetDBParameterWithoutCMD("@WorkingDate", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                        SpParam(2) = GetDBParameterWithoutCMD("@TableName ", DbType.String, dtsrting, ParameterDirection.Input)
-                        SpParam(3) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        SpParam(4) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        SpParam(1) = GetDBParameterWithoutCMD("@WorkingDate", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                        SpParam(2) = GetDBParameterWithoutCMD("@TableName ", System.Data.DbType.String, dtsrting, ParameterDirection.Input)
+                        SpParam(3) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        SpParam(4) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
                         dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPTRNTIEUPBANKBRANCH", SpParam, False, 0, True)
 
@@ -1251,12 +1251,12 @@ Partial Public Class ClsReport2
                     Else ' not for oracle but for sqlserver
                         ReDim SpParam(5)
 
-                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        SpParam(1) = GetDBParameterWithoutCMD("@WorkingDate", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                        SpParam(2) = GetDBParameterWithoutCMD("@ShowSecondDate ", DbType.Int16, ShowSecondDate, ParameterDirection.Input)
-                        SpParam(3) = GetDBParameterWithoutCMD("@ByteReportType ", DbType.Int16, objReportExcep.mByteReportType, ParameterDirection.Input)
-                        SpParam(4) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        SpParam(5) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        SpParam(1) = GetDBParameterWithoutCMD("@WorkingDate", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                        SpParam(2) = GetDBParameterWithoutCMD("@ShowSecondDate ", System.Data.DbType.Int16, ShowSecondDate, ParameterDirection.Input)
+                        SpParam(3) = GetDBParameterWithoutCMD("@ByteReportType ", System.Data.DbType.Int16, objReportExcep.mByteReportType, ParameterDirection.Input)
+                        SpParam(4) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        SpParam(5) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
                         dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPACTEMPINACTIVEMARKING", SpParam, False, 0, True)
 
@@ -1295,11 +1295,11 @@ Partial Public Class ClsReport2
                     Else ' for sqlserver
                         ReDim SpParam(4)
 
-                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        SpParam(1) = GetDBParameterWithoutCMD("@TrnDate", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                        SpParam(2) = GetDBParameterWithoutCMD("@TableName", DbType.String, dtsrting, ParameterDirection.Input)
-                        SpParam(3) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        SpParam(4) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        SpParam(1) = GetDBParameterWithoutCMD("@TrnDate", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                        SpParam(2) = GetDBParameterWithoutCMD("@TableName", System.Data.DbType.String, dtsrting, ParameterDirection.Input)
+                        SpParam(3) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        SpParam(4) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
                         dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPRejectedTransactionList", SpParam, False, 0, True)
 
@@ -1329,10 +1329,10 @@ Partial Public Class ClsReport2
                     Else ' for sqlserver
                         ReDim SpParam(3)
 
-                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        SpParam(1) = GetDBParameterWithoutCMD("@WorkingDate", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                        SpParam(2) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        SpParam(3) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        SpParam(1) = GetDBParameterWithoutCMD("@WorkingDate", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                        SpParam(2) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        SpParam(3) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
                         dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPNEWCUSTOMEROPENED", SpParam, False, 0, True)
 
@@ -1385,10 +1385,10 @@ Partial Public Class ClsReport2
                     Else 'for sqlserver
                         ReDim SpParam(3)
 
-                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        SpParam(1) = GetDBParameterWithoutCMD("@WorkingDate", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                        SpParam(2) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        SpParam(3) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        SpParam(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        SpParam(1) = GetDBParameterWithoutCMD("@WorkingDate", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                        SpParam(2) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        SpParam(3) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
                         dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPNEWSIOPENED", SpParam, False, 0, True)
 
@@ -1427,11 +1427,11 @@ Partial Public Class ClsReport2
 
                     ElseIf Me.DBtype = DataBaseTypeEnum.sqlserver Then
                         ReDim SpParam(4)
-                        SpParam(0) = GetDBParameterWithoutCMD("@TemTable", DbType.String, strTempTable, ParameterDirection.Input)
-                        SpParam(1) = GetDBParameterWithoutCMD("@TrnDate", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                        SpParam(2) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        SpParam(3) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        SpParam(4) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        SpParam(0) = GetDBParameterWithoutCMD("@TemTable", System.Data.DbType.String, strTempTable, ParameterDirection.Input)
+                        SpParam(1) = GetDBParameterWithoutCMD("@TrnDate", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                        SpParam(2) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        SpParam(3) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        SpParam(4) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
                         dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPSignaturesPhotoNotRecevied", SpParam, False, 0, True)
 
                     End If
@@ -1463,10 +1463,10 @@ Partial Public Class ClsReport2
                             dssharetransactions = OpenDataTableWithSP_Oracle("LANVOVEX_REPEXCPVISAEXPIRYDT", oraReportCmd, 0)
                         Else
                             ReDim SpParam(3)
-                            SpParam(0) = GetDBParameterWithoutCMD("@WorkingDate", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                            SpParam(1) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                            SpParam(2) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                            SpParam(3) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                            SpParam(0) = GetDBParameterWithoutCMD("@WorkingDate", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                            SpParam(1) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                            SpParam(2) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                            SpParam(3) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
                             dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPVISAEXPIRYDT", SpParam, False, 0, True)
                         End If
@@ -1501,10 +1501,10 @@ Partial Public Class ClsReport2
                             dssharetransactions = OpenDataTableWithSP_Oracle("LANVOVEX_REPEXCPPASSPORTEXPIRYDT", oraReportCmd, 0)
                         Else
                             ReDim SpParam(3)
-                            SpParam(0) = GetDBParameterWithoutCMD("@WorkingDate", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                            SpParam(1) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                            SpParam(2) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                            SpParam(3) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                            SpParam(0) = GetDBParameterWithoutCMD("@WorkingDate", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                            SpParam(1) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                            SpParam(2) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                            SpParam(3) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
                             dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPPASSPORTEXPIRYDT", SpParam, False, 0, True)
                         End If

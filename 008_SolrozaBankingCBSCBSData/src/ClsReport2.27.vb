@@ -117,14 +117,14 @@ Partial Public Class ClsReport2
                     ' ReDim with 7 gives eight elements, indexes 0 to 7. The last one receives the
                     ' procedure's return value.
                     ReDim SqlParameters(7)
-                    SqlParameters(0) = GetDBParameterWithoutCMD("@ExceptionReport", DbType.Int32, IIf(mExceptionReport = True, 1, 0), ParameterDirection.Input)
-                    SqlParameters(1) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                    SqlParameters(2) = GetDBParameterWithoutCMD("@ShowSecondDate", DbType.Int32, IIf(showsecondDate = True, 1, 0), ParameterDirection.Input)
-                    SqlParameters(3) = GetDBParameterWithoutCMD("@ByteReportType", DbType.Int32, objCall.mByteReportType, ParameterDirection.Input)
-                    SqlParameters(4) = GetDBParameterWithoutCMD("@StAcno", DbType.Double, mStartAcNo, ParameterDirection.Input)
-                    SqlParameters(5) = GetDBParameterWithoutCMD("@EnAcno", DbType.Double, mEndAcNo, ParameterDirection.Input)
-                    SqlParameters(6) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                    SqlParameters(7) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                    SqlParameters(0) = GetDBParameterWithoutCMD("@ExceptionReport", System.Data.DbType.Int32, IIf(mExceptionReport = True, 1, 0), ParameterDirection.Input)
+                    SqlParameters(1) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                    SqlParameters(2) = GetDBParameterWithoutCMD("@ShowSecondDate", System.Data.DbType.Int32, IIf(showsecondDate = True, 1, 0), ParameterDirection.Input)
+                    SqlParameters(3) = GetDBParameterWithoutCMD("@ByteReportType", System.Data.DbType.Int32, objCall.mByteReportType, ParameterDirection.Input)
+                    SqlParameters(4) = GetDBParameterWithoutCMD("@StAcno", System.Data.DbType.Double, mStartAcNo, ParameterDirection.Input)
+                    SqlParameters(5) = GetDBParameterWithoutCMD("@EnAcno", System.Data.DbType.Double, mEndAcNo, ParameterDirection.Input)
+                    SqlParameters(6) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                    SqlParameters(7) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
                     dtbJointname = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPNewAcOpeningSubJointName", SqlParameters, False, 0, True)
                 End If
                 ' The array is cleared so the next fetch builds a fresh list with its own size.
@@ -164,12 +164,12 @@ Partial Public Class ClsReport2
                     dtbGuardian = OpenDataTableWithSP_Oracle("LANVOVEX_REPEXCPNewAcOpnSubGuard", SqlCmd, 0)
                 Else
                     ReDim SqlParameters(5)
-                    SqlParameters(0) = GetDBParameterWithoutCMD("@ExceptionReport", DbType.Int32, IIf(mExceptionReport = True, 1, 0), ParameterDirection.Input)
-                    SqlParameters(1) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                    SqlParameters(2) = GetDBParameterWithoutCMD("@StAcno", DbType.Double, mStartAcNo, ParameterDirection.Input)
-                    SqlParameters(3) = GetDBParameterWithoutCMD("@EnAcno", DbType.Double, mEndAcNo, ParameterDirection.Input)
-                    SqlParameters(4) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                    SqlParameters(5) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                    SqlParameters(0) = GetDBParameterWithoutCMD("@ExceptionReport", System.Data.DbType.Int32, IIf(mExceptionReport = True, 1, 0), ParameterDirection.Input)
+                    SqlParameters(1) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                    SqlParameters(2) = GetDBParameterWithoutCMD("@StAcno", System.Data.DbType.Double, mStartAcNo, ParameterDirection.Input)
+                    SqlParameters(3) = GetDBParameterWithoutCMD("@EnAcno", System.Data.DbType.Double, mEndAcNo, ParameterDirection.Input)
+                    SqlParameters(4) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                    SqlParameters(5) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
                     dtbGuardian = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPNewAcOpeningSubguardian", SqlParameters, False, 0, True)
                 End If
                 SqlParameters = Nothing
@@ -197,14 +197,14 @@ Partial Public Class ClsReport2
                     dtbNominee = OpenDataTableWithSP_Oracle("LANVOVEX_REPEXCPNewAcOpnSubNom", SqlCmd, 0)
                 Else
                     ReDim SqlParameters(7)
-                    SqlParameters(0) = GetDBParameterWithoutCMD("@ExceptionReport", DbType.Int32, IIf(mExceptionReport = True, 1, 0), ParameterDirection.Input)
-                    SqlParameters(1) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                    SqlParameters(2) = GetDBParameterWithoutCMD("@ShowSecondDate", DbType.Int32, IIf(showsecondDate = True, 1, 0), ParameterDirection.Input)
-                    SqlParameters(3) = GetDBParameterWithoutCMD("@ByteReportType", DbType.Int32, objCall.mByteReportType, ParameterDirection.Input)
-                    SqlParameters(4) = GetDBParameterWithoutCMD("@StAcno", DbType.Double, mStartAcNo, ParameterDirection.Input)
-                    SqlParameters(5) = GetDBParameterWithoutCMD("@EnAcno", DbType.Double, mEndAcNo, ParameterDirection.Input)
-                    SqlParameters(6) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                    SqlParameters(7) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                    SqlParameters(0) = GetDBParameterWithoutCMD("@ExceptionReport", System.Data.DbType.Int32, IIf(mExceptionReport = True, 1, 0), ParameterDirection.Input)
+                    SqlParameters(1) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                    SqlParameters(2) = GetDBParameterWithoutCMD("@ShowSecondDate", System.Data.DbType.Int32, IIf(showsecondDate = True, 1, 0), ParameterDirection.Input)
+                    SqlParameters(3) = GetDBParameterWithoutCMD("@ByteReportType", System.Data.DbType.Int32, objCall.mByteReportType, ParameterDirection.Input)
+                    SqlParameters(4) = GetDBParameterWithoutCMD("@StAcno", System.Data.DbType.Double, mStartAcNo, ParameterDirection.Input)
+                    SqlParameters(5) = GetDBParameterWithoutCMD("@EnAcno", System.Data.DbType.Double, mEndAcNo, ParameterDirection.Input)
+                    SqlParameters(6) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                    SqlParameters(7) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
                     dtbNominee = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPNewAcOpeningSubNominees", SqlParameters, False, 0, True)
                 End If
                 SqlParameters = Nothing
@@ -232,12 +232,12 @@ Partial Public Class ClsReport2
                     dtbSignatories = OpenDataTableWithSP_Oracle("LANVOVEX_REPEXCPNewAcOpnSubSign", SqlCmd, 0)
                 Else
                     ReDim SqlParameters(5)
-                    SqlParameters(0) = GetDBParameterWithoutCMD("@ExceptionReport", DbType.Int32, IIf(mExceptionReport = True, 1, 0), ParameterDirection.Input)
-                    SqlParameters(1) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                    SqlParameters(2) = GetDBParameterWithoutCMD("@StAcno", DbType.Double, mStartAcNo, ParameterDirection.Input)
-                    SqlParameters(3) = GetDBParameterWithoutCMD("@EnAcno", DbType.Double, mEndAcNo, ParameterDirection.Input)
-                    SqlParameters(4) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                    SqlParameters(5) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                    SqlParameters(0) = GetDBParameterWithoutCMD("@ExceptionReport", System.Data.DbType.Int32, IIf(mExceptionReport = True, 1, 0), ParameterDirection.Input)
+                    SqlParameters(1) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                    SqlParameters(2) = GetDBParameterWithoutCMD("@StAcno", System.Data.DbType.Double, mStartAcNo, ParameterDirection.Input)
+                    SqlParameters(3) = GetDBParameterWithoutCMD("@EnAcno", System.Data.DbType.Double, mEndAcNo, ParameterDirection.Input)
+                    SqlParameters(4) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                    SqlParameters(5) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
                     dtbSignatories = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPNewAcOpeningSubSignatories", SqlParameters, False, 0, True)
                 End If
                 SqlParameters = Nothing
@@ -263,12 +263,12 @@ Partial Public Class ClsReport2
                     dtbRemarks = OpenDataTableWithSP_Oracle("LANVOVEX_REPEXCPNewAcOpnSubRem", SqlCmd, 0)
                 Else
                     ReDim SqlParameters(5)
-                    SqlParameters(0) = GetDBParameterWithoutCMD("@ExceptionReport", DbType.Int32, IIf(mExceptionReport = True, 1, 0), ParameterDirection.Input)
-                    SqlParameters(1) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                    SqlParameters(2) = GetDBParameterWithoutCMD("@StAcno", DbType.Double, mStartAcNo, ParameterDirection.Input)
-                    SqlParameters(3) = GetDBParameterWithoutCMD("@EnAcno", DbType.Double, mEndAcNo, ParameterDirection.Input)
-                    SqlParameters(4) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                    SqlParameters(5) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                    SqlParameters(0) = GetDBParameterWithoutCMD("@ExceptionReport", System.Data.DbType.Int32, IIf(mExceptionReport = True, 1, 0), ParameterDirection.Input)
+                    SqlParameters(1) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                    SqlParameters(2) = GetDBParameterWithoutCMD("@StAcno", System.Data.DbType.Double, mStartAcNo, ParameterDirection.Input)
+                    SqlParameters(3) = GetDBParameterWithoutCMD("@EnAcno", System.Data.DbType.Double, mEndAcNo, ParameterDirection.Input)
+                    SqlParameters(4) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                    SqlParameters(5) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
                     dtbRemarks = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPNewAcOpeningSubRemarks", SqlParameters, False, 0, True)
                 End If
                 SqlParameters = Nothing
@@ -300,14 +300,14 @@ Partial Public Class ClsReport2
                         dtbLoanDetail = OpenDataTableWithSP_Oracle("LANVOVEX_REPEXCPNewAcOpnSublndtl", SqlCmd, 0)
                     Else
                         ReDim SqlParameters(7)
-                        SqlParameters(0) = GetDBParameterWithoutCMD("@ExceptionReport", DbType.Int32, IIf(mExceptionReport = True, 1, 0), ParameterDirection.Input)
-                        SqlParameters(1) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        SqlParameters(2) = GetDBParameterWithoutCMD("@ShowSecondDate", DbType.Int32, IIf(showsecondDate = True, 1, 0), ParameterDirection.Input)
-                        SqlParameters(3) = GetDBParameterWithoutCMD("@ByteReportType", DbType.Int32, objCall.mByteReportType, ParameterDirection.Input)
-                        SqlParameters(4) = GetDBParameterWithoutCMD("@StAcno", DbType.Double, mStartAcNo, ParameterDirection.Input)
-                        SqlParameters(5) = GetDBParameterWithoutCMD("@EnAcno", DbType.Double, mEndAcNo, ParameterDirection.Input)
-                        SqlParameters(6) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        SqlParameters(7) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        SqlParameters(0) = GetDBParameterWithoutCMD("@ExceptionReport", System.Data.DbType.Int32, IIf(mExceptionReport = True, 1, 0), ParameterDirection.Input)
+                        SqlParameters(1) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        SqlParameters(2) = GetDBParameterWithoutCMD("@ShowSecondDate", System.Data.DbType.Int32, IIf(showsecondDate = True, 1, 0), ParameterDirection.Input)
+                        SqlParameters(3) = GetDBParameterWithoutCMD("@ByteReportType", System.Data.DbType.Int32, objCall.mByteReportType, ParameterDirection.Input)
+                        SqlParameters(4) = GetDBParameterWithoutCMD("@StAcno", System.Data.DbType.Double, mStartAcNo, ParameterDirection.Input)
+                        SqlParameters(5) = GetDBParameterWithoutCMD("@EnAcno", System.Data.DbType.Double, mEndAcNo, ParameterDirection.Input)
+                        SqlParameters(6) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        SqlParameters(7) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
                         dtbLoanDetail = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPNewAcOpeningSubloandetails", SqlParameters, False, 0, True)
                     End If
                     SqlParameters = Nothing
@@ -340,14 +340,14 @@ Partial Public Class ClsReport2
                         dtbLoanRepayment = OpenDataTableWithSP_Oracle("LANVOVEX_REPEXCPNewAcOpSublnrepay", SqlCmd, 0)
                     Else
                         ReDim SqlParameters(7)
-                        SqlParameters(0) = GetDBParameterWithoutCMD("@ExceptionReport", DbType.Int32, IIf(mExceptionReport = True, 1, 0), ParameterDirection.Input)
-                        SqlParameters(1) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        SqlParameters(2) = GetDBParameterWithoutCMD("@ShowSecondDate", DbType.Int32, IIf(showsecondDate = True, 1, 0), ParameterDirection.Input)
-                        SqlParameters(3) = GetDBParameterWithoutCMD("@ByteReportType", DbType.Int32, objCall.mByteReportType, ParameterDirection.Input)
-                        SqlParameters(4) = GetDBParameterWithoutCMD("@StAcno", DbType.Double, mStartAcNo, ParameterDirection.Input)
-                        SqlParameters(5) = GetDBParameterWithoutCMD("@EnAcno", DbType.Double, mEndAcNo, ParameterDirection.Input)
-                        SqlParameters(6) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        SqlParameters(7) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        SqlParameters(0) = GetDBParameterWithoutCMD("@ExceptionReport", System.Data.DbType.Int32, IIf(mExceptionReport = True, 1, 0), ParameterDirection.Input)
+                        SqlParameters(1) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        SqlParameters(2) = GetDBParameterWithoutCMD("@ShowSecondDate", System.Data.DbType.Int32, IIf(showsecondDate = True, 1, 0), ParameterDirection.Input)
+                        SqlParameters(3) = GetDBParameterWithoutCMD("@ByteReportType", System.Data.DbType.Int32, objCall.mByteReportType, ParameterDirection.Input)
+                        SqlParameters(4) = GetDBParameterWithoutCMD("@StAcno", System.Data.DbType.Double, mStartAcNo, ParameterDirection.Input)
+                        SqlParameters(5) = GetDBParameterWithoutCMD("@EnAcno", System.Data.DbType.Double, mEndAcNo, ParameterDirection.Input)
+                        SqlParameters(6) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        SqlParameters(7) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
                         dtbLoanRepayment = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPNewAcOpeningSubloanrepayment", SqlParameters, False, 0, True)
                     End If
                     SqlParameters = Nothing
@@ -421,18 +421,18 @@ Partial Public Class ClsReport2
                     dtbLimitDetails = OpenDataTableWithSP_Oracle("LANVOVEX_REPEXCPNewAcOpSubLimAcc", SqlCmd, 0)
                 Else
                     ReDim SqlParameters(9)
-                    SqlParameters(0) = GetDBParameterWithoutCMD("@ExceptionReport", DbType.Int32, IIf(mExceptionReport = True, 1, 0), ParameterDirection.Input)
-                    SqlParameters(1) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                    SqlParameters(2) = GetDBParameterWithoutCMD("@ShowSecondDate", DbType.Int32, IIf(showsecondDate = True, 1, 0), ParameterDirection.Input)
-                    SqlParameters(3) = GetDBParameterWithoutCMD("@ByteReportType", DbType.Int32, objCall.mByteReportType, ParameterDirection.Input)
-                    SqlParameters(4) = GetDBParameterWithoutCMD("@StAcno", DbType.Double, mStartAcNo, ParameterDirection.Input)
-                    SqlParameters(5) = GetDBParameterWithoutCMD("@EnAcno", DbType.Double, mEndAcNo, ParameterDirection.Input)
+                    SqlParameters(0) = GetDBParameterWithoutCMD("@ExceptionReport", System.Data.DbType.Int32, IIf(mExceptionReport = True, 1, 0), ParameterDirection.Input)
+                    SqlParameters(1) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                    SqlParameters(2) = GetDBParameterWithoutCMD("@ShowSecondDate", System.Data.DbType.Int32, IIf(showsecondDate = True, 1, 0), ParameterDirection.Input)
+                    SqlParameters(3) = GetDBParameterWithoutCMD("@ByteReportType", System.Data.DbType.Int32, objCall.mByteReportType, ParameterDirection.Input)
+                    SqlParameters(4) = GetDBParameterWithoutCMD("@StAcno", System.Data.DbType.Double, mStartAcNo, ParameterDirection.Input)
+                    SqlParameters(5) = GetDBParameterWithoutCMD("@EnAcno", System.Data.DbType.Double, mEndAcNo, ParameterDirection.Input)
                     ' The SQL Server limit procedure takes ten parameters, indexes 0 to 9,
                     ' including the DP renewal flag and the working date.
-                    SqlParameters(6) = GetDBParameterWithoutCMD("@strDPChkLmtCond", DbType.Int32, IIf(objParm.CheckDPRenewal = True, 1, 0), ParameterDirection.Input)
-                    SqlParameters(7) = GetDBParameterWithoutCMD("@TrnDate", DbType.DateTime, mWorkingDate, ParameterDirection.Input)
-                    SqlParameters(8) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                    SqlParameters(9) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                    SqlParameters(6) = GetDBParameterWithoutCMD("@strDPChkLmtCond", System.Data.DbType.Int32, IIf(objParm.CheckDPRenewal = True, 1, 0), ParameterDirection.Input)
+                    SqlParameters(7) = GetDBParameterWithoutCMD("@TrnDate", System.Data.DbType.DateTime, mWorkingDate, ParameterDirection.Input)
+                    SqlParameters(8) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                    SqlParameters(9) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
                     dtbLimitDetails = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPNewAcOpeningSubLimitAccount", SqlParameters, False, 0, True)
                 End If
                 SqlParameters = Nothing
@@ -461,12 +461,12 @@ Partial Public Class ClsReport2
                         dtbSuretyDetails = OpenDataTableWithSP_Oracle("LANVOVEX_REPEXCPNewAcOpSubSurety", SqlCmd, 0)
                     Else
                         ReDim SqlParameters(5)
-                        SqlParameters(0) = GetDBParameterWithoutCMD("@ExceptionReport", DbType.Int32, IIf(mExceptionReport = True, 1, 0), ParameterDirection.Input)
-                        SqlParameters(1) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        SqlParameters(2) = GetDBParameterWithoutCMD("@StAcno", DbType.Double, mStartAcNo, ParameterDirection.Input)
-                        SqlParameters(3) = GetDBParameterWithoutCMD("@EnAcno", DbType.Double, mEndAcNo, ParameterDirection.Input)
-                        SqlParameters(4) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        SqlParameters(5) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        SqlParameters(0) = GetDBParameterWithoutCMD("@ExceptionReport", System.Data.DbType.Int32, IIf(mExceptionReport = True, 1, 0), ParameterDirection.Input)
+                        SqlParameters(1) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        SqlParameters(2) = GetDBParameterWithoutCMD("@StAcno", System.Data.DbType.Double, mStartAcNo, ParameterDirection.Input)
+                        SqlParameters(3) = GetDBParameterWithoutCMD("@EnAcno", System.Data.DbType.Double, mEndAcNo, ParameterDirection.Input)
+                        SqlParameters(4) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        SqlParameters(5) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
                         dtbSuretyDetails = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPNewAcOpeningSubSuretyAccount", SqlParameters, False, 0, True)
                     End If
                     SqlParameters = Nothing
@@ -775,12 +775,12 @@ Partial Public Class ClsReport2
                     dtbAllBranchData = OpenDataTableWithSP_Oracle("LANVOVEX_REPEXCPNewAcOpeningMain", SqlCmd, 0)
                 Else
                     ReDim SqlParameters(5)
-                    SqlParameters(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                    SqlParameters(1) = GetDBParameterWithoutCMD("@ShowSecondDate", DbType.Double, IIf(showsecondDate = True, 1, 0), ParameterDirection.Input)
-                    SqlParameters(2) = GetDBParameterWithoutCMD("@ByteReportType", DbType.Double, objCall.mByteReportType, ParameterDirection.Input)
-                    SqlParameters(3) = GetDBParameterWithoutCMD("@TemTable", DbType.String, strSecondTable, ParameterDirection.Input)
-                    SqlParameters(4) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                    SqlParameters(5) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                    SqlParameters(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                    SqlParameters(1) = GetDBParameterWithoutCMD("@ShowSecondDate", System.Data.DbType.Double, IIf(showsecondDate = True, 1, 0), ParameterDirection.Input)
+                    SqlParameters(2) = GetDBParameterWithoutCMD("@ByteReportType", System.Data.DbType.Double, objCall.mByteReportType, ParameterDirection.Input)
+                    SqlParameters(3) = GetDBParameterWithoutCMD("@TemTable", System.Data.DbType.String, strSecondTable, ParameterDirection.Input)
+                    SqlParameters(4) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                    SqlParameters(5) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
                     dtbAllBranchData = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPNewAcOpeningMain", SqlParameters, False, 0, True)
                 End If
                 SqlParameters = Nothing

@@ -73,13 +73,13 @@ Partial Public Class ClsReport2
                         ' filled below. The bound must equal the last index used.
                         ReDim para(3)
 
-                        para(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        para(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
 
-                        para(1) = GetDBParameterWithoutCMD("@mvrReportFor", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                        para(2) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        para(1) = GetDBParameterWithoutCMD("@mvrReportFor", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                        para(2) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                         ' Every SQL Server call declares a return-value slot, but its value is not
                         ' read here.
-                        para(3) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        para(3) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
                         mOpendep = OpenDataTableWithStoredProc("VSTL_REPEXCPDepositNewOpenedScroll", para)
                         Erase para
@@ -144,11 +144,11 @@ Partial Public Class ClsReport2
                     Else
                         ReDim para(4)
 
-                        para(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        para(1) = GetDBParameterWithoutCMD("@mvrReportFor", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                        para(2) = GetDBParameterWithoutCMD("@TableName", DbType.String, mTableName, ParameterDirection.Input)
-                        para(3) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        para(4) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        para(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        para(1) = GetDBParameterWithoutCMD("@mvrReportFor", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                        para(2) = GetDBParameterWithoutCMD("@TableName", System.Data.DbType.String, mTableName, ParameterDirection.Input)
+                        para(3) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        para(4) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
                         mOpendep = OpenDataTableWithStoredProc("VSTL_REPEXCPDepositRenewal", para)
                         Erase para
@@ -188,10 +188,10 @@ Partial Public Class ClsReport2
                         mOpendep = OpenDataTableWithSP_Oracle("VSTL_REPEXCPDepTrntoOverdue", Cmd, 0)
                     Else
                         ReDim para(3)
-                        para(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        para(1) = GetDBParameterWithoutCMD("@mvrReportFor", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                        para(2) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        para(3) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        para(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        para(1) = GetDBParameterWithoutCMD("@mvrReportFor", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                        para(2) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        para(3) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
                         mOpendep = OpenDataTableWithStoredProc("VSTL_REPEXCPDepositTrntoOverdue", para)
                         Erase para
 
@@ -215,11 +215,11 @@ Partial Public Class ClsReport2
                     If DBType = DataBaseTypeEnum.SQLSERVER Then
                         ReDim para(4)
 
-                        para(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        para(1) = GetDBParameterWithoutCMD("@mvrReportFor", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                        para(2) = GetDBParameterWithoutCMD("@mIntTableCode", DbType.Int32, mIntTableCode, ParameterDirection.Input)
-                        para(3) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        para(4) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        para(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        para(1) = GetDBParameterWithoutCMD("@mvrReportFor", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                        para(2) = GetDBParameterWithoutCMD("@mIntTableCode", System.Data.DbType.Int32, mIntTableCode, ParameterDirection.Input)
+                        para(3) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        para(4) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
                         mOpendepList = OpenDataTableWithStoredProc("VSTL_REPEXCPDepositExtendedScroll", para)
                         Erase para
@@ -343,9 +343,9 @@ Partial Public Class ClsReport2
                     ElseIf DBType = DataBaseTypeEnum.SQLSERVER Then
                         ReDim para(2)
 
-                        para(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        para(1) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        para(2) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        para(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        para(1) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        para(2) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
                         mOpendep = OpenDataTableWithStoredProc("VSTL_REPEXCPDepositNewListofInstalmentDue", para)
                         Erase para
@@ -395,11 +395,11 @@ Partial Public Class ClsReport2
                         mOpendep = OpenDataTableWithSP_Oracle("VSTL_REPEXCPDEPOSITCLOSED", Cmd, 0)
                     Else
                         ReDim para(4)
-                        para(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        para(1) = GetDBParameterWithoutCMD("@mvrReportFor", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                        para(2) = GetDBParameterWithoutCMD("@TableName", DbType.String, mTableName, ParameterDirection.Input)
-                        para(3) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        para(4) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        para(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        para(1) = GetDBParameterWithoutCMD("@mvrReportFor", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                        para(2) = GetDBParameterWithoutCMD("@TableName", System.Data.DbType.String, mTableName, ParameterDirection.Input)
+                        para(3) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        para(4) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
                         mOpendep = OpenDataTableWithStoredProc("VSTL_REPEXCPDepositClosed", para)
                     End If
@@ -433,10 +433,10 @@ Partial Public Class ClsReport2
                         mOpendep = OpenDataTableWithSP_Oracle("VSTL_REPEXCPDepositConverted", Cmd, 0)
                     ElseIf DBType = DataBaseTypeEnum.SQLSERVER Then
                         ReDim para(3)
-                        para(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        para(1) = GetDBParameterWithoutCMD("@mvrReportFor", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                        para(2) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        para(3) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        para(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        para(1) = GetDBParameterWithoutCMD("@mvrReportFor", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                        para(2) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        para(3) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
                         mOpendep = OpenDataTableWithStoredProc("VSTL_REPEXCPDepositConverted", para)
                         Erase para
@@ -479,11 +479,11 @@ Partial Public Class ClsReport2
                         mOpendepList = OpenDataTableWithSP_Oracle("VSTL_REPEXCPDepositACCorr", Cmd, 0)
                     Else
                         ReDim para(4)
-                        para(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        para(1) = GetDBParameterWithoutCMD("@mvrReportFor", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                        para(2) = GetDBParameterWithoutCMD("@mIntTableCode", DbType.Int32, mIntTableCode, ParameterDirection.Input)
-                        para(3) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        para(4) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        para(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        para(1) = GetDBParameterWithoutCMD("@mvrReportFor", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                        para(2) = GetDBParameterWithoutCMD("@mIntTableCode", System.Data.DbType.Int32, mIntTableCode, ParameterDirection.Input)
+                        para(3) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        para(4) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
                         mOpendepList = OpenDataTableWithStoredProc("VSTL_REPEXCPDepositACCorrection", para)
                         Erase para
@@ -534,10 +534,10 @@ Partial Public Class ClsReport2
                         mOpendep = OpenDataTableWithSP_Oracle("VSTL_REPEXCPDepositReprintList", Cmd, 0)
                     Else
                         ReDim para(3)
-                        para(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        para(1) = GetDBParameterWithoutCMD("@mvrReportFor", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                        para(2) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        para(3) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        para(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        para(1) = GetDBParameterWithoutCMD("@mvrReportFor", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                        para(2) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        para(3) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
                         mOpendep = OpenDataTableWithStoredProc("VSTL_REPEXCPDepositReprintList", para)
                         Erase para
@@ -572,10 +572,10 @@ Partial Public Class ClsReport2
                         mOpendep = OpenDataTableWithSP_Oracle("VSTL_REPEXCPDEPOPENEDNOTPRINT", Cmd, 0)
                     Else
                         ReDim para(3)
-                        para(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        para(1) = GetDBParameterWithoutCMD("@mvrReportFor", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                        para(2) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        para(3) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        para(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        para(1) = GetDBParameterWithoutCMD("@mvrReportFor", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                        para(2) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        para(3) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
                         mOpendep = OpenDataTableWithStoredProc("VSTL_REPEXCPDepositOpenedbutnotPrint", para)
                         Erase para
@@ -609,10 +609,10 @@ Partial Public Class ClsReport2
                         mOpendep = OpenDataTableWithSP_Oracle("VSTL_REPEXCPDEPOPENSAVTOFIXED", Cmd, 0)
                     Else
                         ReDim para(3)
-                        para(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        para(1) = GetDBParameterWithoutCMD("@mvrReportFor", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                        para(2) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        para(3) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        para(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        para(1) = GetDBParameterWithoutCMD("@mvrReportFor", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                        para(2) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        para(3) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
                         mOpendep = OpenDataTableWithStoredProc("VSTL_REPEXCPDepositOpenedFromSavingtoFixed", para)
                         Erase para
@@ -653,11 +653,11 @@ Partial Public Class ClsReport2
                         mOpendep = OpenDataTableWithSP_Oracle("VSTL_REPEXCPLSTDEPPREMATURED", Cmd, 0)
                     Else
                         ReDim para(4)
-                        para(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        para(1) = GetDBParameterWithoutCMD("@WorkingDate", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                        para(2) = GetDBParameterWithoutCMD("@TableName ", DbType.String, mTableName, ParameterDirection.Input)
-                        para(3) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        para(4) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        para(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        para(1) = GetDBParameterWithoutCMD("@WorkingDate", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                        para(2) = GetDBParameterWithoutCMD("@TableName ", System.Data.DbType.String, mTableName, ParameterDirection.Input)
+                        para(3) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        para(4) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
                         mOpendep = OpenDataTableWithStoredProc("VSTL_REPEXCPLSTDEPPREMATURED", para)
                     End If
 
@@ -701,11 +701,11 @@ Partial Public Class ClsReport2
                         mOpendep = OpenDataTableWithSP_Oracle("VSTL_REPEXCPDEPOSITRELCUSTODY", Cmd, 0)
                     Else
                         ReDim para(4)
-                        para(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        para(1) = GetDBParameterWithoutCMD("@WorkingDate", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                        para(2) = GetDBParameterWithoutCMD("@Status", DbType.Int32, mintExceptionRep, ParameterDirection.Input)
-                        para(3) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        para(4) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        para(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        para(1) = GetDBParameterWithoutCMD("@WorkingDate", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                        para(2) = GetDBParameterWithoutCMD("@Status", System.Data.DbType.Int32, mintExceptionRep, ParameterDirection.Input)
+                        para(3) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        para(4) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
                         mOpendep = OpenDataTableWithStoredProc("VSTL_REPEXCPDEPOSITRELCUSTODY", para)
                     End If
@@ -762,12 +762,12 @@ Partial Public Class ClsReport2
                         mOpendep = OpenDataTableWithSP_Oracle("VSTL_REPEXCPLSTINTINCOMELEAKAG", Cmd, 0)
                     Else
                         ReDim para(5)
-                        para(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        para(1) = GetDBParameterWithoutCMD("@WorkingDate", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                        para(2) = GetDBParameterWithoutCMD("@TableName ", DbType.String, mTableName, ParameterDirection.Input)
-                        para(3) = GetDBParameterWithoutCMD("@Status", DbType.Int32, mOpVarLen, ParameterDirection.Input)
-                        para(4) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        para(5) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        para(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        para(1) = GetDBParameterWithoutCMD("@WorkingDate", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                        para(2) = GetDBParameterWithoutCMD("@TableName ", System.Data.DbType.String, mTableName, ParameterDirection.Input)
+                        para(3) = GetDBParameterWithoutCMD("@Status", System.Data.DbType.Int32, mOpVarLen, ParameterDirection.Input)
+                        para(4) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        para(5) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
                         mOpendep = OpenDataTableWithStoredProc("VSTL_REPEXCPLSTINTINCOMELEAKAGE", para)
 
@@ -811,11 +811,11 @@ Partial Public Class ClsReport2
                     Else
                         ReDim para(4)
 
-                        para(0) = GetDBParameterWithoutCMD("@WorkingDate", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                        para(1) = GetDBParameterWithoutCMD("@TableName ", DbType.String, mTableName, ParameterDirection.Input)
-                        para(2) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        para(3) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        para(4) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        para(0) = GetDBParameterWithoutCMD("@WorkingDate", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                        para(1) = GetDBParameterWithoutCMD("@TableName ", System.Data.DbType.String, mTableName, ParameterDirection.Input)
+                        para(2) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        para(3) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        para(4) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
                         mOpendep = OpenDataTableWithStoredProc("VSTL_REPEXCPDELETEDTRAN", para)
                     End If
 
@@ -859,11 +859,11 @@ Partial Public Class ClsReport2
                         mOpendep = OpenDataTableWithSP_Oracle("VSTL_REPEXCPDEPORELATEDSI", Cmd, 0)
                     Else
                         ReDim para(4)
-                        para(0) = GetDBParameterWithoutCMD("@Status", DbType.Int32, mOpVarLen, ParameterDirection.Input)
-                        para(1) = GetDBParameterWithoutCMD("@WorkingDate", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                        para(2) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        para(3) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        para(4) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        para(0) = GetDBParameterWithoutCMD("@Status", System.Data.DbType.Int32, mOpVarLen, ParameterDirection.Input)
+                        para(1) = GetDBParameterWithoutCMD("@WorkingDate", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                        para(2) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        para(3) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        para(4) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
                         mOpendep = OpenDataTableWithStoredProc("VSTL_REPEXCPDEPORELATEDSI", para)
                     End If
 
@@ -919,11 +919,11 @@ Partial Public Class ClsReport2
                         mOpendep = OpenDataTableWithSP_Oracle("VSTL_REPEXCPRECPTBOOKRECV", Cmd, 0)
                     Else
                         ReDim para(4)
-                        para(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        para(1) = GetDBParameterWithoutCMD("@WorkingDate", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                        para(2) = GetDBParameterWithoutCMD("@TableName ", DbType.String, mTableName, ParameterDirection.Input)
-                        para(3) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        para(4) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        para(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        para(1) = GetDBParameterWithoutCMD("@WorkingDate", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                        para(2) = GetDBParameterWithoutCMD("@TableName ", System.Data.DbType.String, mTableName, ParameterDirection.Input)
+                        para(3) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        para(4) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
                         mOpendep = OpenDataTableWithStoredProc("VSTL_REPEXCPRECPTBOOKRECV", para)
                     End If
 
@@ -938,8 +938,8 @@ Partial Public Class ClsReport2
 
                     Else
                         ReDim para(1)
-                        para(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        para(1) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        para(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        para(1) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
                         mOpendepList = OpenDataTableWithStoredProc("VSTL_REPEXCPRECPTBOOKRECVSUB", para)
                     End If
                     myExReport.m_Report.Database.Tables(0).SetDataSource(mOpendep)

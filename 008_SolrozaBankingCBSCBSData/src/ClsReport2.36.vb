@@ -106,12 +106,12 @@ Partial Public Class ClsReport2
                         ' ReDim with upper bound 5 gives six slots, indexes 0 to 5. The last slot
                         ' receives the procedure's return value.
                         ReDim sqlParameters(5)
-                        sqlParameters(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        sqlParameters(1) = GetDBParameterWithoutCMD("@WorkingDate", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                        sqlParameters(2) = GetDBParameterWithoutCMD("@ShowSecondDate ", DbType.Int16, mShowSecondDateNew, ParameterDirection.Input)
-                        sqlParameters(3) = GetDBParameterWithoutCMD("@ByteReportType ", DbType.Int16, m_RES.mByteReportType, ParameterDirection.Input)
-                        sqlParameters(4) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        sqlParameters(5) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        sqlParameters(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        sqlParameters(1) = GetDBParameterWithoutCMD("@WorkingDate", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                        sqlParameters(2) = GetDBParameterWithoutCMD("@ShowSecondDate ", System.Data.DbType.Int16, mShowSecondDateNew, ParameterDirection.Input)
+                        sqlParameters(3) = GetDBParameterWithoutCMD("@ByteReportType ", System.Data.DbType.Int16, m_RES.mByteReportType, ParameterDirection.Input)
+                        sqlParameters(4) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        sqlParameters(5) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
                         daTable = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPOPRTOINOPR", sqlParameters, False, 0, True)
                     End If
                 Else
@@ -124,12 +124,12 @@ Partial Public Class ClsReport2
                         daTable = OpenDataTableWithSP_Oracle("LANVOVEX_REPEXCPACINOPRTOOPR", mOraCmd, 0)
                     Else
                         ReDim sqlParameters(5)
-                        sqlParameters(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                        sqlParameters(1) = GetDBParameterWithoutCMD("@WorkingDate", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                        sqlParameters(2) = GetDBParameterWithoutCMD("@ShowSecondDate ", DbType.Int16, mShowSecondDateNew, ParameterDirection.Input)
-                        sqlParameters(3) = GetDBParameterWithoutCMD("@ByteReportType ", DbType.Int16, m_RES.mByteReportType, ParameterDirection.Input)
-                        sqlParameters(4) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                        sqlParameters(5) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                        sqlParameters(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                        sqlParameters(1) = GetDBParameterWithoutCMD("@WorkingDate", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                        sqlParameters(2) = GetDBParameterWithoutCMD("@ShowSecondDate ", System.Data.DbType.Int16, mShowSecondDateNew, ParameterDirection.Input)
+                        sqlParameters(3) = GetDBParameterWithoutCMD("@ByteReportType ", System.Data.DbType.Int16, m_RES.mByteReportType, ParameterDirection.Input)
+                        sqlParameters(4) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                        sqlParameters(5) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
                         daTable = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPACINOPRTOOPR", sqlParameters, False, 0, True)
                     End If
                 End If
@@ -481,13 +481,13 @@ Partial Public Class ClsReport2
             Else
                 ' Upper bound 6 gives seven slots, including @TableName and the return value.
                 ReDim sqlParameters(6)
-                sqlParameters(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                sqlParameters(1) = GetDBParameterWithoutCMD("@TrnDate", DbType.DateTime, mvrReportFor, ParameterDirection.Input)
-                sqlParameters(2) = GetDBParameterWithoutCMD("@TableName", DbType.String, mTableName, ParameterDirection.Input)
-                sqlParameters(3) = GetDBParameterWithoutCMD("@ShowSecondDate", DbType.Int32, IIf(mShowSecondDate, 1, 0), ParameterDirection.Input)
-                sqlParameters(4) = GetDBParameterWithoutCMD("@ByteReportType", DbType.Int32, m_RES.mByteReportType, ParameterDirection.Input)
-                sqlParameters(5) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                sqlParameters(6) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                sqlParameters(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                sqlParameters(1) = GetDBParameterWithoutCMD("@TrnDate", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
+                sqlParameters(2) = GetDBParameterWithoutCMD("@TableName", System.Data.DbType.String, mTableName, ParameterDirection.Input)
+                sqlParameters(3) = GetDBParameterWithoutCMD("@ShowSecondDate", System.Data.DbType.Int32, IIf(mShowSecondDate, 1, 0), ParameterDirection.Input)
+                sqlParameters(4) = GetDBParameterWithoutCMD("@ByteReportType", System.Data.DbType.Int32, m_RES.mByteReportType, ParameterDirection.Input)
+                sqlParameters(5) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                sqlParameters(6) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
                 daTable = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPDeletedTrnList", sqlParameters, False, 0, True)
             End If
 

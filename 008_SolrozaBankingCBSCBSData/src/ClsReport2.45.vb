@@ -183,19 +183,19 @@ Partial Public Class ClsReport2
 
                 ' ReDim gives seven slots, indexes 0 to 6, one for each parameter below.
                 ReDim sparam(6)
-                sparam(0) = GetDBParameterWithoutCMD("@dtSupdate", DbType.DateTime, dtSupdate, ParameterDirection.Input)
-                sparam(1) = GetDBParameterWithoutCMD("@pCurr", DbType.String, pCurr, ParameterDirection.Input)
-                sparam(2) = GetDBParameterWithoutCMD("@mworkingdate", DbType.DateTime, mworkingdate, ParameterDirection.Input)
-                sparam(3) = GetDBParameterWithoutCMD("@mbranchcode", DbType.Int32, mbranchcode, ParameterDirection.Input)
-                sparam(4) = GetDBParameterWithoutCMD("@Terminal", DbType.Int32, terminalid, ParameterDirection.Input)
+                sparam(0) = GetDBParameterWithoutCMD("@dtSupdate", System.Data.DbType.DateTime, dtSupdate, ParameterDirection.Input)
+                sparam(1) = GetDBParameterWithoutCMD("@pCurr", System.Data.DbType.String, pCurr, ParameterDirection.Input)
+                sparam(2) = GetDBParameterWithoutCMD("@mworkingdate", System.Data.DbType.DateTime, mworkingdate, ParameterDirection.Input)
+                sparam(3) = GetDBParameterWithoutCMD("@mbranchcode", System.Data.DbType.Int32, mbranchcode, ParameterDirection.Input)
+                sparam(4) = GetDBParameterWithoutCMD("@Terminal", System.Data.DbType.Int32, terminalid, ParameterDirection.Input)
                 If CDate(dtSupdate) <> mworkingdate Then
-                    sparam(5) = GetDBParameterWithoutCMD("@sTableName", DbType.String, GetMonthTableName(dtSupdate), ParameterDirection.Input)
+                    sparam(5) = GetDBParameterWithoutCMD("@sTableName", System.Data.DbType.String, GetMonthTableName(dtSupdate), ParameterDirection.Input)
                 Else
-                    sparam(5) = GetDBParameterWithoutCMD("@sTableName", DbType.String, "DAILYTRANSACTIONS", ParameterDirection.Input)
+                    sparam(5) = GetDBParameterWithoutCMD("@sTableName", System.Data.DbType.String, "DAILYTRANSACTIONS", ParameterDirection.Input)
                 End If
 
 
-                sparam(6) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                sparam(6) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
                 dTable = OpenDataTableWithStoredProc("LANVOVEX_TransferBatchSumm", sparam, False, 0, True)
                 sparam = Nothing
             End If

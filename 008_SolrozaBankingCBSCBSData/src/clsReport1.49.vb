@@ -238,18 +238,18 @@ Partial Public Class ClsReport1
                     ' An upper index of 11 gives twelve slots: eleven inputs plus the return
                     ' value.
                     Dim DBCom(11) As SqlParameter
-                    DBCom(0) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                    DBCom(1) = GetDBParameterWithoutCMD("@FromDate", DbType.DateTime, FromDate, ParameterDirection.Input)
-                    DBCom(2) = GetDBParameterWithoutCMD("@ToDate", DbType.DateTime, ToDate, ParameterDirection.Input)
-                    DBCom(3) = GetDBParameterWithoutCMD("@TOBranchCode", DbType.Int32, mToBrCode, ParameterDirection.Input)
-                    DBCom(4) = GetDBParameterWithoutCMD("@WorkingDate", DbType.DateTime, mWorkingDate, ParameterDirection.Input)
-                    DBCom(5) = GetDBParameterWithoutCMD("@ReportType", DbType.Int16, Reporttype, ParameterDirection.Input)
-                    DBCom(6) = GetDBParameterWithoutCMD("@FromDepNo", DbType.Double, mFromDepNo, ParameterDirection.Input)
-                    DBCom(7) = GetDBParameterWithoutCMD("@ToDepNo", DbType.Double, mToDepNo, ParameterDirection.Input)
-                    DBCom(8) = GetDBParameterWithoutCMD("@FromAcNo", DbType.Double, mFromAcno, ParameterDirection.Input)
-                    DBCom(9) = GetDBParameterWithoutCMD("@ToAcNo", DbType.Double, mToAcno, ParameterDirection.Input)
-                    DBCom(10) = GetDBParameterWithoutCMD("@TableName", DbType.String, strTable, ParameterDirection.Input)
-                    DBCom(11) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                    DBCom(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                    DBCom(1) = GetDBParameterWithoutCMD("@FromDate", System.Data.DbType.DateTime, FromDate, ParameterDirection.Input)
+                    DBCom(2) = GetDBParameterWithoutCMD("@ToDate", System.Data.DbType.DateTime, ToDate, ParameterDirection.Input)
+                    DBCom(3) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
+                    DBCom(4) = GetDBParameterWithoutCMD("@WorkingDate", System.Data.DbType.DateTime, mWorkingDate, ParameterDirection.Input)
+                    DBCom(5) = GetDBParameterWithoutCMD("@ReportType", System.Data.DbType.Int16, Reporttype, ParameterDirection.Input)
+                    DBCom(6) = GetDBParameterWithoutCMD("@FromDepNo", System.Data.DbType.Double, mFromDepNo, ParameterDirection.Input)
+                    DBCom(7) = GetDBParameterWithoutCMD("@ToDepNo", System.Data.DbType.Double, mToDepNo, ParameterDirection.Input)
+                    DBCom(8) = GetDBParameterWithoutCMD("@FromAcNo", System.Data.DbType.Double, mFromAcno, ParameterDirection.Input)
+                    DBCom(9) = GetDBParameterWithoutCMD("@ToAcNo", System.Data.DbType.Double, mToAcno, ParameterDirection.Input)
+                    DBCom(10) = GetDBParameterWithoutCMD("@TableName", System.Data.DbType.String, strTable, ParameterDirection.Input)
+                    DBCom(11) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
                     DtReport = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPDepositByCash", DBCom, False, 0, True)
                     DBCom = Nothing
                 End If

@@ -77,32 +77,32 @@ Partial Public Class ClsReport2
                 ' Twenty slots, indices 0 to 19. A new parameter needs a larger bound here.
                 ReDim sqlParams(19)
                 'Set the Stored Procedure Parameter...
-                sqlParams(0) = GetDBParameterWithoutCMD("@DeptStatus", DbType.Int16, DeptStatus, ParameterDirection.Input)
-                sqlParams(1) = GetDBParameterWithoutCMD("@DeptSelection", DbType.Int16, DeptSelection, ParameterDirection.Input)
-                sqlParams(2) = GetDBParameterWithoutCMD("@DeptVal", DbType.Int16, DeptVal, ParameterDirection.Input)
-                sqlParams(3) = GetDBParameterWithoutCMD("@DeptName", DbType.String, DeptName, ParameterDirection.Input)
-                sqlParams(4) = GetDBParameterWithoutCMD("@pFromCurrency", DbType.String, pFromCurrency, ParameterDirection.Input)
-                sqlParams(5) = GetDBParameterWithoutCMD("@pTrnType", DbType.String, pTrnType, ParameterDirection.Input)
-                sqlParams(6) = GetDBParameterWithoutCMD("@mBatchTally", DbType.Int16, mBatchTally, ParameterDirection.Input)
-                sqlParams(7) = GetDBParameterWithoutCMD("@mAuthorised", DbType.Int16, mAuthorised, ParameterDirection.Input)
-                sqlParams(8) = GetDBParameterWithoutCMD("@mScrollDate", DbType.Date, mScrollDate, ParameterDirection.Input)
-                sqlParams(9) = GetDBParameterWithoutCMD("@mTerminalNo", DbType.Int32, mTerminalNo, ParameterDirection.Input)
-                sqlParams(10) = GetDBParameterWithoutCMD("@mWorkingDate", DbType.Date, mWorkingDate, ParameterDirection.Input)
-                sqlParams(11) = GetDBParameterWithoutCMD("@mBranchCode ", DbType.Int32, mBranchCode, ParameterDirection.Input)
-                sqlParams(12) = GetDBParameterWithoutCMD("@userid", DbType.String, userid, ParameterDirection.Input)
-                sqlParams(13) = GetDBParameterWithoutCMD("@sBType", DbType.String, sBType, ParameterDirection.Input)
-                sqlParams(14) = GetDBParameterWithoutCMD("@sSchType", DbType.String, sSchType, ParameterDirection.Input)
+                sqlParams(0) = GetDBParameterWithoutCMD("@DeptStatus", System.Data.DbType.Int16, DeptStatus, ParameterDirection.Input)
+                sqlParams(1) = GetDBParameterWithoutCMD("@DeptSelection", System.Data.DbType.Int16, DeptSelection, ParameterDirection.Input)
+                sqlParams(2) = GetDBParameterWithoutCMD("@DeptVal", System.Data.DbType.Int16, DeptVal, ParameterDirection.Input)
+                sqlParams(3) = GetDBParameterWithoutCMD("@DeptName", System.Data.DbType.String, DeptName, ParameterDirection.Input)
+                sqlParams(4) = GetDBParameterWithoutCMD("@pFromCurrency", System.Data.DbType.String, pFromCurrency, ParameterDirection.Input)
+                sqlParams(5) = GetDBParameterWithoutCMD("@pTrnType", System.Data.DbType.String, pTrnType, ParameterDirection.Input)
+                sqlParams(6) = GetDBParameterWithoutCMD("@mBatchTally", System.Data.DbType.Int16, mBatchTally, ParameterDirection.Input)
+                sqlParams(7) = GetDBParameterWithoutCMD("@mAuthorised", System.Data.DbType.Int16, mAuthorised, ParameterDirection.Input)
+                sqlParams(8) = GetDBParameterWithoutCMD("@mScrollDate", System.Data.DbType.Date, mScrollDate, ParameterDirection.Input)
+                sqlParams(9) = GetDBParameterWithoutCMD("@mTerminalNo", System.Data.DbType.Int32, mTerminalNo, ParameterDirection.Input)
+                sqlParams(10) = GetDBParameterWithoutCMD("@mWorkingDate", System.Data.DbType.Date, mWorkingDate, ParameterDirection.Input)
+                sqlParams(11) = GetDBParameterWithoutCMD("@mBranchCode ", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
+                sqlParams(12) = GetDBParameterWithoutCMD("@userid", System.Data.DbType.String, userid, ParameterDirection.Input)
+                sqlParams(13) = GetDBParameterWithoutCMD("@sBType", System.Data.DbType.String, sBType, ParameterDirection.Input)
+                sqlParams(14) = GetDBParameterWithoutCMD("@sSchType", System.Data.DbType.String, sSchType, ParameterDirection.Input)
                 ' Keep this choice the same as the Oracle branch so both databases read the same
                 ' table for the same dates.
                 If mScrollDate <> mWorkingDate Then
-                    sqlParams(15) = GetDBParameterWithoutCMD("@strTranTally", DbType.String, "MONTHLYTRANSACTIONS", ParameterDirection.Input)
+                    sqlParams(15) = GetDBParameterWithoutCMD("@strTranTally", System.Data.DbType.String, "MONTHLYTRANSACTIONS", ParameterDirection.Input)
                 Else
-                    sqlParams(15) = GetDBParameterWithoutCMD("@strTranTally", DbType.String, "DAILYTRANSACTIONS", ParameterDirection.Input)
+                    sqlParams(15) = GetDBParameterWithoutCMD("@strTranTally", System.Data.DbType.String, "DAILYTRANSACTIONS", ParameterDirection.Input)
                 End If
-                sqlParams(16) = GetDBParameterWithoutCMD("@mFromBranch", DbType.Int32, mFromBranch, ParameterDirection.Input)
-                sqlParams(17) = GetDBParameterWithoutCMD("@mToBranch", DbType.Int32, mToBranch, ParameterDirection.Input)
-                sqlParams(18) = GetDBParameterWithoutCMD("@mScrollDateTo", DbType.DateTime, mScrollDateTo, ParameterDirection.Input)
-                sqlParams(19) = GetDBParameterWithoutCMD("@ReturnVal", DbType.Int16, 0, ParameterDirection.ReturnValue)
+                sqlParams(16) = GetDBParameterWithoutCMD("@mFromBranch", System.Data.DbType.Int32, mFromBranch, ParameterDirection.Input)
+                sqlParams(17) = GetDBParameterWithoutCMD("@mToBranch", System.Data.DbType.Int32, mToBranch, ParameterDirection.Input)
+                sqlParams(18) = GetDBParameterWithoutCMD("@mScrollDateTo", System.Data.DbType.DateTime, mScrollDateTo, ParameterDirection.Input)
+                sqlParams(19) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
                 dt = OpenDataTableWithStoredProc("vstl_REPTransferTally", sqlParams, False, 0, True)
             End If

@@ -297,9 +297,9 @@ Partial Public Class clsReport5
             Else
                 ' ReDim Params(2) gives three slots, 0 to 2, one per procedure argument.
                 ReDim Params(2)
-                Params(0) = GetDBParameterWithoutCMD("@TrnDate", DbType.DateTime, mTrnDate, ParameterDirection.Input)
-                Params(1) = GetDBParameterWithoutCMD("@Parm ", DbType.String, IIf(pReport = 1, "A", "S"), ParameterDirection.Input)
-                Params(2) = GetDBParameterWithoutCMD("@BranchCode", DbType.Int32, pBranchCode, ParameterDirection.Input)
+                Params(0) = GetDBParameterWithoutCMD("@TrnDate", System.Data.DbType.DateTime, mTrnDate, ParameterDirection.Input)
+                Params(1) = GetDBParameterWithoutCMD("@Parm ", System.Data.DbType.String, IIf(pReport = 1, "A", "S"), ParameterDirection.Input)
+                Params(2) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, pBranchCode, ParameterDirection.Input)
                 dtTable = OpenDataTableWithStoredProc("MBBalTellyWithGLBranchWise", Params, False, 0, True)
                 Params = Nothing
             End If
