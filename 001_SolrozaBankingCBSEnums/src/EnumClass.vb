@@ -261,6 +261,7 @@ Public Class EnumClass
         SuitFile
         Decree
         NPA
+        PartDormant
     End Enum
 
     Public Enum AccountTypeEnum
@@ -1074,6 +1075,17 @@ Public Class EnumClass
         FENMELIO
         [Private]
         RBI_CBS
+        Islamic_Afghani
+        IBA
+        British
+        Islamic_Dinar
+        Islamic_Rupee
+        ES
+        PRIRIBEX
+        SELRETOR
+        Bank_ZoneOffice
+        Cooperative_Specified_Bank
+        Deposit_Taking_Banking
     End Enum
 
     Public Enum BankNatureLDB
@@ -1141,6 +1153,7 @@ Public Class EnumClass
         Employee
         Split
         Assets
+        SOCIETYAC
     End Enum
 
     Public Enum BaseTypeEnum
@@ -1462,6 +1475,7 @@ Public Class EnumClass
 
     Public Enum BranchConst
         ALLBRANCHES
+        SuperControllerBranch
     End Enum
 
     Public Enum BranchMastTokenTypesEnum
@@ -2763,11 +2777,14 @@ Public Class EnumClass
         OBC_REGISTER_BOOK_RECEIPT
         OBC_REGISTER_BOOK_REALISE
         OBC_BOOK_REGISTER
+        rptDcbStatment
     End Enum
 
     Public Enum enumReportName
         BranchWiseDABandCashOnHand
         DailyDepositPositionBMA
+        Rpt_RemDDDUpReg
+        Rpt_RemDDCanReg
     End Enum
 
     Public Enum EnumSignatoriesProcess
@@ -3062,6 +3079,7 @@ Public Class EnumClass
         pnAccountPayableGL
         GLPayable
         GLReceivalbe
+        ReceiptPayment
     End Enum
 
     Public Enum GLRPSELECTTYPE
@@ -3151,6 +3169,7 @@ Public Class EnumClass
         BalBookGrpSubGrp
         StatmentListMultiBalGroupNPA
         saccountbalshort
+        AccountRiskCategorySummaryReport
     End Enum
 
     Public Enum ICCRemittanceOperationType
@@ -4067,6 +4086,7 @@ Public Class EnumClass
     Public Enum ProgIdEnum
         prgidDDIssueRegChennai
         prgidddissueregister
+        EVBEFENLedgerStatement
     End Enum
 
     Public Enum QueryType
@@ -4362,6 +4382,9 @@ Public Class EnumClass
         HTML
         EXcel
         NormalBS
+        Horizontal
+        Landscape
+        rptSummary
     End Enum
 
     Public Enum ReversalTypeEnum
@@ -4561,6 +4584,8 @@ Public Class EnumClass
         eRptFileOption_Text
         CrystalWebReport
         rftCrystal
+        ENGLISHREPORT
+        RPF
     End Enum
 
     Public Enum RTGSMessageType
@@ -5823,6 +5848,8 @@ Public Class EnumClass
 
     Public Enum TranStatusEnum
         PayOrder
+        Cleared
+        Pending
     End Enum
 
     Public Enum TransTypeEnum
@@ -5944,6 +5971,10 @@ Public Class EnumClass
 
     Public Enum TypeOfProductEnum
         InsuranceAc
+        Current
+        Loan
+        Saving
+        TermDeposit
     End Enum
 
     Public Enum UserAuthoEnum
@@ -5989,6 +6020,7 @@ Public Class EnumClass
         ATM
         CardTrn
         CI
+        TransferAccountingEntry
     End Enum
 
     Public Enum VoucherTakingModule
@@ -6018,6 +6050,14 @@ Public Class EnumClass
         Debit
         AccountClosed
         CVT
+        Computerised
+        Manual
+        Corporate
+        GVoucher
+        Voucher
+        JournalCredit
+        TransferCredit
+        TransferDebit
     End Enum
 
     Public Enum VoucherTypesEnum
@@ -6843,6 +6883,286 @@ Public Class EnumClass
     Public Enum YesNoEnum
         No = 0
         Yes = 1
+    End Enum
+
+    ' Report numbers and options named by the 008 report classes (issue 11).
+    Public Enum EnumTrnScroll
+        Transfer
+        BranchWise
+    End Enum
+
+    Public Enum BorrorAdv
+        AdvanceAccounts
+        BorrowingAccounts
+    End Enum
+
+    Public Enum CardRequestStatus
+        Embossing
+        ISOResponsed
+    End Enum
+
+    Public Enum eAccountType
+        SBAccounts
+        FDAccounts
+        RecurringAccount
+        DepositLoans
+        DepositsScheme
+        ID_LOAN_ACCOUNT
+        ID_CC_ACCOUNT
+        eLocker
+        eGLPL
+        eDeposits
+        eLoans
+        eCurrentAndSavings
+        ePayorder
+        Saving
+        ACCOUNT_TYPE_CASHCREDIT
+        ACCOUNT_TYPE_LOANS
+        Deposit
+        Loan
+        Cash
+        TermDeposit
+    End Enum
+
+    Public Enum eBaseTypes
+        BT_CURACC
+        BT_DEPOSIT
+        btGlobal
+        btLoan
+        btOperative
+        btTermDeposit
+    End Enum
+
+    Public Enum ACStatus
+        gconAcStaDebitConditions
+    End Enum
+
+    Public Enum ACReports
+        rptLoanAcLienCRAR
+        rptMonthlyDemandCollection
+        rptCompromiseLoanDetails
+    End Enum
+
+    Public Enum CReportIndex
+        SqlQueryList
+        NPA_Slab_Wise
+        LoanOverDue
+    End Enum
+
+    Public Enum CallingProjectCode
+        Rep9022
+    End Enum
+
+    Public Enum CommonReportCode
+        PeriodWiseDeposit
+        GetFreezeAccounts
+        GetFreezeCustomerList
+    End Enum
+
+    Public Enum CtrlRepPlus
+        ControlFormReg
+        VELTAZOSalaryReport
+        KGBSCSTFarmersReport
+    End Enum
+
+    Public Enum ENReportList
+        INTERESTACCCRUEDREPORT
+        InsurancePremiumDetailReport
+        InsurancePremiumSummaryReport
+        InterBankBorrowingReport
+        RatioAnalysisReport
+    End Enum
+
+    Public Enum ERP
+        DailyDepositCheckList
+        DailyDepositGrScrolls
+        DailyDepositColIndFullRegister
+        DailyDepositActuals
+        DailyDepositDefaulters
+        AgentWiseCollection
+        DailyDepositBalanceBook
+        DailyDepositGrScrollsCollind
+        BalanceConfirmation
+    End Enum
+
+    Public Enum EnumReportList
+        AdvanceInspectionSecDueList
+        SecurityDueRegister
+    End Enum
+
+    Public Enum RemitRegister
+        ALL_Register
+    End Enum
+
+    Public Enum RemitTrntype
+        DD_CANCEL
+        DD_REVALIDATE
+    End Enum
+
+    Public Enum Report
+        UserLevelRegister
+        BranchStatus
+        MobileBakingAlert
+    End Enum
+
+    Public Enum ReportCode
+        GetMaxDebitBal
+        GetPartyStatementDatewise
+        TransactionCheckList
+        GetBackUpDetails
+        GetClgBankwiseTotalData
+        GetClgBankwiseListingData
+        GetControllingBranchData
+    End Enum
+
+    Public Enum ReportList
+        Trial_Balance_With_PL
+        TrialBalanceIndex_Landscape
+        Trial_Balance_Landscape
+        Trial_Balance
+        Trial_Balance_Indexed
+        Supplementary
+        SurityForLoanReport
+    End Enum
+
+    Public Enum ReportName
+        RepCashDeno_With
+        RepCashDenoVault
+        RepCashDeno_Without
+        RepCashDeno_Without_Vault
+        Cash_PaidSummary
+        Cash_Paid
+        Cash_PaidVault
+    End Enum
+
+    Public Enum ReportNos
+        rpt_GetLoanSecurityRegister
+        rpt_AdvanceLoanTurnOverReport
+    End Enum
+
+    Public Enum ReportOnScreenApproach
+        AcssTransactionReport
+        ChangeHistoryDayEndReport
+    End Enum
+
+    Public Enum ReportVchType
+        ECSByDate
+        ECSBranchWise
+        ECSMonthlyNBranchwise
+        ECSRejectionSummary
+    End Enum
+
+    Public Enum Reports
+        SecurityWiseReport
+        SecurityWiseReportSumm
+        DemandCollection
+        DemandCollection2
+        DCRRegister
+        DCRRegister2
+        DCRRegister3
+        DCRRegister4
+    End Enum
+
+    Public Enum ReportsIC
+        LoanDisbursed
+        GoldPurchase
+    End Enum
+
+    Public Enum SBRegister
+        CurrencyRate
+        CPCSRReg
+        CPCSRegDateWise
+        CapitalIssue
+        CalpitalBidderReport
+    End Enum
+
+    Public Enum ScheduleTypes
+        ScheduleTypeWise
+    End Enum
+
+    Public Enum TypeOfAppCall
+        Today_s_Call
+        Old_Call
+        Both_Call
+    End Enum
+
+    Public Enum VSForReports
+        CustomerGrpWise
+        bTaxDeductedSummary
+        bTDSPartySummary
+        ChequeBkStockReg
+        ChkBkDespatch
+        NonBankingPayReg
+        mSupplierReg
+    End Enum
+
+    Public Enum ePrintAndReportList
+        LCTR
+        LCTRSummery
+        StatEmailDet
+        EmailStatSummery
+        BranchWiseClearingView
+    End Enum
+
+    Public Enum eReportNames
+        BorrAcLedgerSt
+        EVBEFENDailyPos
+        EVBEFENBorLoanRepaymentSche
+        BorrLoanRepayScheDetail
+        EVBEFENLoanRepaymentSche
+        LoanRepaymentSCheduleEVBEFENDetail
+    End Enum
+
+    Public Enum enumRptName
+        RptFLDSIQPat
+        RptITRatePat
+        RptTDRatePat
+        RptCrREC
+        RptTaxPatt
+        VATPattern
+        RptHoCashPos
+    End Enum
+
+    Public Enum rptFiles
+        GetCustNoChangeHistoryReport
+    End Enum
+
+    Public Enum REFERENCE_MODULE_CODE
+        CLUB_REPORT
+        SecRegPrintSecAcTypeWiseClubSumm
+        SecurityRegister17
+        SecurityRegister17Sum
+        SecurityRegister5
+    End Enum
+
+    Public Enum REPORT_HEADER
+        InTroDucerWise
+        OutWardClearingVoucher
+    End Enum
+
+    Public Enum CRPTID
+        RD_PERIODWISEDEPOSIT
+        RD_DCBCOMPONENTWISE
+        RW_PRODUCT
+    End Enum
+
+    Public Enum enumReports
+        Rep_CreditAdvice
+        Rep_SlipBookingData
+        Rep_MofGlobalchqReport
+        CashierwiseSummaryScroll
+        REJECTION_REASON_REPORT
+        RETIRE_EMPLOYEE_AC_LIST
+        NewAccountOpeningHD
+        Customer_Document
+        SeniorCitizen_Reg
+        ForwardBooking_Reg
+        OffLine_Limit_Entry
+        Clearing_Banks
+        Clearing_Branches
+        HO_Clearing_Banks
+        HoExtract
+        RptALMFdPeriodAmt
     End Enum
 
 End Class

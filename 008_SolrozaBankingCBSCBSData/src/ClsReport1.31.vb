@@ -540,7 +540,7 @@ Partial Public Class ClsReport1
                 ' The zone-office form splits each cashier's day into MOF, BANK and OTHER rows and
                 ' adds a subtotal subreport per group. Other bank natures produce one row per
                 ' cashier.
-                If pBankNature = NatureOfInst.Bank_ZoneOffice Then
+                If pBankNature = BankNatureEnum.Bank_ZoneOffice Then
                     Dim strSqlMOF As New StringBuilder
                     Dim strSqlOther As New StringBuilder
                     Dim sqlMOFInclude As String = ""
@@ -824,7 +824,7 @@ Partial Public Class ClsReport1
                     ' They are summed from the day's OptionId 5 rows that remained after the
                     ' rewrite above. Each subquery is tied to the cashier's branch and currency,
                     ' and an empty sum yields NULL, not 0.
-                    If pBankNature = NatureOfInst.Cooperative_Specified_Bank Then
+                    If pBankNature = BankNatureEnum.Cooperative_Specified_Bank Then
                         strSQLGetData = "select " & DisplayCoins & " as DisplayCoins , b.code as cashiernumber,u.AlphaCode, (Select sum(d.c1000) from " & strTmpTable & " D where D.CashierNumber=B.code and d.optionid = 5 and d.authorised=1 and " & _
                                         "(" & IsNullForSQL & "(d.status,0)=0 or " & IsNullForSQL & "(d.status,0)=5) and d.branchcode =b.branchcode and d.Trndate = '" & strSqldenoDate & "' " & _
                                         " and d.currencycode=b.currencycode) as p1000, " & _
@@ -925,7 +925,7 @@ Partial Public Class ClsReport1
                     ' those rows already form the opening columns. With it included, 10 notes of
                     ' 1000 on an OptionId 5 row would show both as p1000 = 10 and as 10 more in
                     ' cr1000.
-                    If pBankNature = NatureOfInst.Cooperative_Specified_Bank Then
+                    If pBankNature = BankNatureEnum.Cooperative_Specified_Bank Then
                         strCrOptionFilter = " and (d.optionid =1 or d.optionid =9 or d.optionid=13) "
                     Else
                         strCrOptionFilter = " and (d.optionid =1 or d.optionid =9 or d.optionid =5 or d.optionid=13) "

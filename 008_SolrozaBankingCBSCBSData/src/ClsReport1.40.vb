@@ -26,7 +26,7 @@ Partial Public Class ClsReport1
         Try
 
             ' Users outside head office see only their own branch's accounts.
-            If mBranchCode <> Enums.EnumHeadBranchCode.HOBRANCHCODE Then strCondition = strCondition & "  and b.branchcode = " & mBranchCode 'forbranch level
+            If mBranchCode <> HOBRANCHCODE Then strCondition = strCondition & "  and b.branchcode = " & mBranchCode 'forbranch level
             If rptObj.GetReport(EnumReportId.rptDcbStatment, EnumClass.RptFileTypeEnum.PDF, True) = False Then
                 Return Nothing
             End If
@@ -156,7 +156,7 @@ Partial Public Class ClsReport1
             Try
                 ' Branch-level output holds a single branch, so the branch group header and footer
                 ' are hidden. Head office shows them.
-                If mBranchCode <> Enums.EnumHeadBranchCode.HOBRANCHCODE Then
+                If mBranchCode <> HOBRANCHCODE Then
                     rptObj.m_Report.ReportDefinition.Areas("GroupHeaderArea2").Sections(0).SectionFormat.EnableSuppress = True
                     rptObj.m_Report.ReportDefinition.Areas("GroupFooterArea2").Sections(0).SectionFormat.EnableSuppress = True
                     rptObj.m_Report.Subreports("rptDCBSummary").ReportDefinition.Areas("GroupHeaderArea1").Sections(0).SectionFormat.EnableSuppress = True

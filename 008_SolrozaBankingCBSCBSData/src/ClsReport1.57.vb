@@ -24,7 +24,7 @@ Partial Public Class ClsReport1
         Dim tempTableName As String = "#tRiskCategory" & Now.ToString("ddMMyyhhss")
         Dim objParameter As dBankParameters = New dBankParameters
         Try
-            If rptObj.GetReport(iCBSReports.AccountRiskCategorySummaryReport, EnumClass.RptFileTypeEnum.CrystalReport, True) Then
+            If rptObj.GetReport(iCBSReportEnum.AccountRiskCategorySummaryReport, EnumClass.RptFileTypeEnum.CrystalReport, True) Then
                 Dim yearEndDate As DateTime : objParameter.GetYearEndDate(yearEndDate)
                 Dim lPrevYearStarteDate As DateTime = yearEndDate.AddYears(-1)
                 Dim lPrevYearEndDate As DateTime = lPrevYearStarteDate.AddDays(1).AddYears(-1)

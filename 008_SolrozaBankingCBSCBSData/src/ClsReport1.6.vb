@@ -45,7 +45,7 @@ Partial Public Class ClsReport1
 
             ' Region dates are used only for detail layouts. A summary layout gets no oissuedate
             ' column at all.
-            If mShowSecondDate = True And TpClsRep.mByteReportType <> ReportType.rptSummary Then
+            If mShowSecondDate = True And TpClsRep.mByteReportType <> ReportTypeEnum.rptSummary Then
                 Date2Str = " ( " & GetRegionDateString(mWorkingDate, True, 1, "", True) & " ) "
                 DateStr = " ( " & GetRegionDateString(mSDate, True, 1, "", True) & " ) "
                 Date3Str = " ( " & GetRegionDateString(mEDate, True, 1, "", True) & " ) "
@@ -53,7 +53,7 @@ Partial Public Class ClsReport1
                 ' match exists.
                 mySql = mySql & " ,(Select regiondate from regiondatemst where englishdate = a.issueddate) as oissuedate "
 
-            ElseIf TpClsRep.mByteReportType <> ReportType.rptSummary Then
+            ElseIf TpClsRep.mByteReportType <> ReportTypeEnum.rptSummary Then
                 ' Empty placeholder so detail layouts always receive an oissuedate column.
                 mySql = mySql & " , '' as oissuedate "
             End If
@@ -123,7 +123,7 @@ Partial Public Class ClsReport1
 
             ' Replaces the criteria built above with the same text plus the region dates in
             ' brackets.
-            If mShowSecondDate = True And TpClsRep.mByteReportType <> ReportType.rptSummary Then
+            If mShowSecondDate = True And TpClsRep.mByteReportType <> ReportTypeEnum.rptSummary Then
                 strCriteria = " cheque No between " & mStChq & " And " & mEndChq &
                  ", Pages between " & mStPage & " And " & mEndPage &
                  ", Issued Date between " & mSDate.ToString(SQLDATEFORMAT(False)) & DateStr & " And " & mEDate.ToString(SQLDATEFORMAT(False)) & Date3Str &
@@ -150,11 +150,11 @@ Partial Public Class ClsReport1
                 ' The detail section is shown only when region dates are requested. For summary
                 ' layouts the template setting is left unchanged.
                 If mShowSecondDate = True Then
-                    If TpClsRep.mByteReportType <> ReportType.rptSummary Then
+                    If TpClsRep.mByteReportType <> ReportTypeEnum.rptSummary Then
                         TpClsRep.m_Report.ReportDefinition.Sections("DetailSection1").SectionFormat.EnableSuppress = False
                     End If
                 Else
-                    If TpClsRep.mByteReportType <> ReportType.rptSummary Then
+                    If TpClsRep.mByteReportType <> ReportTypeEnum.rptSummary Then
                         TpClsRep.m_Report.ReportDefinition.Sections("DetailSection1").SectionFormat.EnableSuppress = True
                     End If
                 End If

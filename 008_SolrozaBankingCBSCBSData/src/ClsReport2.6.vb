@@ -268,12 +268,12 @@ BLNNODATA:
                 If mopttype = 1 Then
                     ' Each type also fixes the voucher type: drafts need Voucher and printstatus
                     ' 1, mail transfers need JV, and telegraphic transfers need GVoucher.
-                    mFltr = mFltr & " and f.subtrcode ='DD' and a.vouchertype =" & Vouchertype.Voucher & " and f.printstatus =1 "
+                    mFltr = mFltr & " and f.subtrcode ='DD' and a.vouchertype =" & VoucherTypeEnum.Voucher & " and f.printstatus =1 "
                     mRptMsg = "Draft Duplicate Register "
                 End If
                 If mopttype = 2 Then
 
-                    mFltr = mFltr & " and f.subtrcode ='MT' and a.vouchertype =" & Vouchertype.JV
+                    mFltr = mFltr & " and f.subtrcode ='MT' and a.vouchertype =" & VoucherTypeEnum.JournalVch
 
 
                     mRptMsg = "Mail Transfer Duplicate Register "
@@ -281,7 +281,7 @@ BLNNODATA:
                 End If
                 If mopttype = 3 Then
 
-                    mFltr = mFltr & " and f.subtrcode ='TT' and a.vouchertype =" & Vouchertype.GVoucher
+                    mFltr = mFltr & " and f.subtrcode ='TT' and a.vouchertype =" & VoucherTypeEnum.GVoucher
 
 
                     mRptMsg = "Telegrafic Transfer Duplicate Register "

@@ -98,7 +98,7 @@ Partial Public Class ClsReportBr1 : Inherits clsCommon
                                   , Optional ByVal dtPL As DataTable = Nothing _
                                   , Optional ByVal pWithPL As Boolean = False _
                                   , Optional ByVal pIsDirectReport As Boolean = False _
-                                  , Optional ByVal mReport As ReportDocument = Nothing, Optional ByVal mByteReportType As Byte = ReportType.Horizontal) As ReportDocument
+                                  , Optional ByVal mReport As ReportDocument = Nothing, Optional ByVal mByteReportType As Byte = ReportTypeEnum.Horizontal) As ReportDocument
 
         Dim intLiabilityCode As Double = 0
         Dim dtrev As DataTable
@@ -175,7 +175,7 @@ Partial Public Class ClsReportBr1 : Inherits clsCommon
                         ' Region dates are looked up only when asked for and the layout is not
                         ' landscape; otherwise both region captions stay empty and the title omits
                         ' them.
-                        If showsecondDate And mByteReportType <> ReportType.Landscape Then
+                        If showsecondDate And mByteReportType <> ReportTypeEnum.Landscape Then
 
                             cmdString = "select  regionDate from RegionDateMst where englishdate = '" & GetDateStringForSQL(DtDate, False) & "'"
                             AddToLog("getTrialBalance", cmdString)
@@ -391,7 +391,7 @@ Partial Public Class ClsReportBr1 : Inherits clsCommon
     Public Function getSupplementary(ByVal DT As DataTable, ByVal DrCr As eSupplimentryOpt, ByVal PgBrk As Boolean, ByVal varDate As Date _
                     , ByVal mWorkingDate As Date _
                     , ByVal mBranchCode As Integer, ByVal UserID As String, ByVal TerminalId As Integer, Optional ByVal BrCode As Integer = 0, Optional ByVal BrName As String = "", Optional ByVal showsecondDate As Boolean = False _
-                    , Optional ByVal pIsDirectReport As Boolean = False, Optional ByVal mReport As ReportDocument = Nothing, Optional ByVal mByteReportType As Byte = ReportType.Horizontal, Optional ByVal pForListing As Short = 0) As ReportDocument
+                    , Optional ByVal pIsDirectReport As Boolean = False, Optional ByVal mReport As ReportDocument = Nothing, Optional ByVal mByteReportType As Byte = ReportTypeEnum.Horizontal, Optional ByVal pForListing As Short = 0) As ReportDocument
         Dim RepObject As New clsCallReport
         Dim blnGetReport As Boolean
 
@@ -416,7 +416,7 @@ Partial Public Class ClsReportBr1 : Inherits clsCommon
                     Dim strRegionDate As String = ""
                     ' As in the trial balance, the region date is shown only for non-landscape
                     ' layouts.
-                    If showsecondDate And mByteReportType <> ReportType.Landscape Then
+                    If showsecondDate And mByteReportType <> ReportTypeEnum.Landscape Then
 
                         Dim cmdString As String = "select  regionDate from RegionDateMst where englishdate = '" & GetDateStringForSQL(varDate, False) & "'"
                         AddToLog("getSupplementary", cmdString)

@@ -52,7 +52,7 @@ Partial Public Class ClsReportHO
                 ' Doubling single quotes keeps the currency code inside its SQL literal.
                 CurrSql = " and UPPER(A.Currencycode) = '" & Curr.ToUpper.Replace("'", "''") & "' "
             End If
-            CurrSql = CurrSql & " and t.actype <> 1 and t.actype <> 2 and t.vouchertype <> " & Voucher.JournalCredit & " "
+            CurrSql = CurrSql & " and t.actype <> 1 and t.actype <> 2 and t.vouchertype <> " & VoucherTypeEnum.JournalCredit & " "
             ' The "is not null" matters: NOT IN against a subquery that yields a null matches no
             ' rows, which would empty the report.
             CurrSql = CurrSql & " and t.AcNo not in (select tellerglacno from CashierAccounts where tellerglacno is not null) "
@@ -60,7 +60,7 @@ Partial Public Class ClsReportHO
             ' Transfer accounting entries and accounts listed in LCTRExcludeAcNo are excluded only
             ' for the bank nature.
             If getBankNature() = BankNatureEnum.Bank Then
-                CurrSql = CurrSql & " and t.vouchertakenfrom <> " & VoucherTakenFrom.TransferAccountingEntry & " "
+                CurrSql = CurrSql & " and t.vouchertakenfrom <> " & VoucherTakenFromEnum.TransferAccountingEntry & " "
                 CurrSql = CurrSql & " and t.AcNo not in (select AcNo from LCTRExcludeAcNo where AcNo is not null) "
             End If
 
@@ -87,10 +87,10 @@ Partial Public Class ClsReportHO
                     CurrSql = CurrSql & " and t.ChequeNumber > 0"
                     CRDR = 2
                 Case 5
-                    CurrSql = CurrSql & " and t.VoucherType = " & Voucher.TransferCredit
+                    CurrSql = CurrSql & " and t.VoucherType = " & VoucherTypeEnum.TransferCredit
                     CRDR = 2
                 Case 6
-                    CurrSql = CurrSql & " and t.VoucherType = " & Voucher.TransferDebit
+                    CurrSql = CurrSql & " and t.VoucherType = " & VoucherTypeEnum.TransferDebit
                     CRDR = 1
             End Select
 

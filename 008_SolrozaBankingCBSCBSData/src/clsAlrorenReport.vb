@@ -444,7 +444,7 @@ AtEnd:
                             "c.code as ccode,  c.limit as climit,c.*,t.* FROM ACCOUNTS A,CUSTOMER C,limitAccount l,limitnature i, " & _
                             " Accounttype t ,purpose p , AccountCodes ac WHERE A.Acno = ac.Acno And a.customernumber = c.code " & _
                             " And a.AcNo = l.AcNo And a.actype = t.code and ac.purpose = p.code and l.LimitNature = i.code " & _
-                            " and a.openingdate <= '" & GetDateStringForSQL(mForDate, False) & "' and c.basetype = " & TypeOfCustomer.Society & " and a.custno in (" & SafeCodeList(mCode) & ") and  ac.purpose in (" & SafeCodeList(mPurpose) & ") order by a.acno"
+                            " and a.openingdate <= '" & GetDateStringForSQL(mForDate, False) & "' and c.basetype = " & CustomerTypesEnum.Society & " and a.custno in (" & SafeCodeList(mCode) & ") and  ac.purpose in (" & SafeCodeList(mPurpose) & ") order by a.acno"
             m_DtFYInfo = Me.OpenDataTable(strQuery, m_DtFYInfo, "", True)
 
             For Each row In m_DtFYInfo.Rows

@@ -723,7 +723,7 @@ Partial Public Class clsReport3
             ' Only GL accounts of ReceiptPayment nature with status 0 or null transactions are
             ' listed. There is one line per account, ordered by account name.
             sqlStr = " select c.name,count(a.auto) as NoOfTrn,sum(a.amount) as Amount,b.acno ,sum(b.clearbalance) as ClearBalance" _
-                    & " from dailytransactions a,glpl b,Accounts c where b.AccountNature = " & EnumGLPLNatureforGL.ReceiptPayment & _
+                    & " from dailytransactions a,glpl b,Accounts c where b.AccountNature = " & GLPLAccountNatureEnum.ReceiptPayment & _
                     " And a.acno = b.acno and " & GetIsNullForSQL() & "(a.status,0)=0 and b.acno=c.acno" _
                     & " group by b.acno,c.name order by name "
             Call AddToLog(SUBNAME, sqlStr)

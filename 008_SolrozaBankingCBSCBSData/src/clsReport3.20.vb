@@ -99,7 +99,7 @@ Partial Public Class clsReport3
                 ' and ConvertedUSDAmt 500. If the Currency table has no row for the reference
                 ' code, the join returns no rows.
                 Select Case getBankNature()
-                    Case CustomerBankNature.ES, CustomerBankNature.Nepal, CustomerBankNature.PRIRIBEX, CustomerBankNature.SELRETOR
+                    Case BankNatureEnum.ES, BankNatureEnum.Nepal, BankNatureEnum.PRIRIBEX, BankNatureEnum.SELRETOR
                         strSQL = " Select c.Notrate,c.IsBasecurrency,(tab.ClosingBal*c.notrate) as ConvertedAmt, c1.notrate as USDNotRate,(tab.ClosingBal*c.notrate/c1.notrate) as ConvertedUSDAmt, tab.* from (" & strSQL & ") tab, Currency c, Currency c1 " & _
                                  " where tab.currencycode =c.code AND C1.CODE='USD' order by tab.branchcode,tab.TrnDate"
                     Case Else

@@ -295,7 +295,7 @@ Partial Public Class clsReport3
 
                             Select Case mBnkNature
 
-                                Case BankNatureEnum.Ex_Im_Bank 'Following Query If Bank Nature is Trade Finance
+                                Case BankNatureEnum.ExportImportBank 'Following Query If Bank Nature is Trade Finance
 
                                     ' The comma join puts Customer after the outer joins. The
                                     ' optional accounts join hangs off c, so a customer with

@@ -64,7 +64,7 @@ Partial Public Class clsReport3
 
 
             '* list classified loan a/c 1 to 6 and > 6 months
-            dsNPA = OpenDataTable(mSql, gStrNull, True)
+            dsNPA = OpenDataTable(mSql, vbNullString, True)
 
             ' Splits each provision by npanature into I (1), A (2) and T (3) columns. The type
             ' code is read from characters 5 to 7 of the account number, and only each account's
@@ -103,7 +103,7 @@ Partial Public Class clsReport3
 
             ' Each query is logged before it runs, so the log shows the SQL behind any failure.
             AddToLog("rnpaCalculation", mSql)
-            rsNpaLast = OpenDataTable(mSql, gStrNull, True)
+            rsNpaLast = OpenDataTable(mSql, vbNullString, True)
 
 
             If dsNPA.Rows.Count > 0 Then
@@ -178,7 +178,7 @@ Partial Public Class clsReport3
                                 dr("acno") & ""
 
                         AddToLog("rnpaCalculation", mSql)
-                        dsInterest = OpenDataTable(mSql, gStrNull, True)
+                        dsInterest = OpenDataTable(mSql, vbNullString, True)
 
                         ' When no interest row matches, intduedate keeps the opening date copied
                         ' in by the main query, because it is not reset with the other columns.
@@ -212,7 +212,7 @@ Partial Public Class clsReport3
                         ' and only row 0, the interestmaster sum, is read below. Outstanding means
                         ' amount less received, reversed and waived amounts, with nulls counted as
                         ' 0.
-                        dsInterest = OpenDataTable(mSql, gStrNull, True)
+                        dsInterest = OpenDataTable(mSql, vbNullString, True)
 
                         If dsInterest.Rows.Count > 0 Then
                             If Not IsDBNull(dsInterest.Rows(0).Item("interest")) Then
@@ -251,7 +251,7 @@ Partial Public Class clsReport3
                         '* find all above 6 Month due interest
 
                         AddToLog("rnpaCalculation", mSql)
-                        dsInterest = OpenDataTable(mSql, gStrNull, True)
+                        dsInterest = OpenDataTable(mSql, vbNullString, True)
 
                         If dsInterest.Rows.Count > 0 Then
                             If Not IsDBNull(dsInterest.Rows(0).Item("interest")) Then
@@ -302,7 +302,7 @@ Partial Public Class clsReport3
                 End If
 
                 AddToLog("rnpaCalculation", mSql)
-                dsInterest = OpenDataTable(mSql, gStrNull, True)
+                dsInterest = OpenDataTable(mSql, vbNullString, True)
 
                 ' With no reason rows the legend prints empty.
                 If dsInterest.Rows.Count = 0 Then

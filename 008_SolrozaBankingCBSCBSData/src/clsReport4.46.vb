@@ -26,7 +26,7 @@ Partial Public Class clsReport4
 
             ' The query runs only when the report definition loads; otherwise the empty table
             ' below yields Nothing.
-            If objcallReport.GetReport(Enums.ReportCode.GetMaxDebitBal, Enums.EnumClass.RptFileTypeEnum.PageWise, True) = True Then
+            If objcallReport.GetReport(Enums.EnumClass.ReportCode.GetMaxDebitBal, Enums.EnumClass.RptFileTypeEnum.PageWise, True) = True Then
 
                 ' Both branches must return the same column names, because the report binds to
                 ' them by name.
@@ -115,7 +115,7 @@ Partial Public Class clsReport4
 
         Try
 
-            If objcallReport.GetReport(Enums.ReportCode.GetPartyStatementDatewise, Enums.EnumClass.RptFileTypeEnum.Summary, True) = True Then
+            If objcallReport.GetReport(Enums.EnumClass.ReportCode.GetPartyStatementDatewise, Enums.EnumClass.RptFileTypeEnum.Summary, True) = True Then
 
                 SQL = "Select " & _
                       "b.name As AccountName,b.Acno ,a.Trndate ,a.OpeningBalance,a.ClosingBalance from balances a,Accounts b where a.Acno= b.AcNo" & _
@@ -183,7 +183,7 @@ Partial Public Class clsReport4
 
         Try
 
-            If objcallReport.GetReport(Enums.ReportCode.TransactionCheckList, Enums.EnumClass.RptFileTypeEnum.Summary, True) = True Then
+            If objcallReport.GetReport(Enums.EnumClass.ReportCode.TransactionCheckList, Enums.EnumClass.RptFileTypeEnum.Summary, True) = True Then
 
                 ' crdr 1 to 3 are credits and 4 to 6 are debits, each as cash, clearing or
                 ' transfer in that order. For example, crdr 5 shows as CLG with its amount under
@@ -251,7 +251,7 @@ Partial Public Class clsReport4
 
         Try
 
-            If objcallReport.GetReport(Enums.ReportCode.GetBackUpDetails, Enums.EnumClass.RptFileTypeEnum.PageWise, True) = True Then
+            If objcallReport.GetReport(Enums.EnumClass.ReportCode.GetBackUpDetails, Enums.EnumClass.RptFileTypeEnum.PageWise, True) = True Then
 
                 ' Only type 0 is shown as intermediate; any other value, including null, prints as
                 ' a day end backup.
@@ -297,7 +297,7 @@ Partial Public Class clsReport4
 
         Try
 
-            If objcallReport.GetReport(Enums.ReportCode.GetClgBankwiseTotalData, Enums.EnumClass.RptFileTypeEnum.PageWise, True) = True Then
+            If objcallReport.GetReport(Enums.EnumClass.ReportCode.GetClgBankwiseTotalData, Enums.EnumClass.RptFileTypeEnum.PageWise, True) = True Then
 
                 ' Each bank gives one row with its cheque count and amount sum. For example,
                 ' cheques of 100, 200 and 300 for bank 5 give cheques 3 and amount 600.
@@ -342,7 +342,7 @@ Partial Public Class clsReport4
 
         Try
 
-            If objcallReport.GetReport(Enums.ReportCode.GetClgBankwiseListingData, Enums.EnumClass.RptFileTypeEnum.PageWise, True) = True Then
+            If objcallReport.GetReport(Enums.EnumClass.ReportCode.GetClgBankwiseListingData, Enums.EnumClass.RptFileTypeEnum.PageWise, True) = True Then
 
                 ' These status, crdr, type and ClgType filters match the bankwise total report, so
                 ' the two agree for a bank. There is no lot filter here, so the listing covers
@@ -392,7 +392,7 @@ Partial Public Class clsReport4
 
         Try
 
-            If objcallReport.GetReport(Enums.ReportCode.GetControllingBranchData, Enums.EnumClass.RptFileTypeEnum.Summary, True) = True Then
+            If objcallReport.GetReport(Enums.EnumClass.ReportCode.GetControllingBranchData, Enums.EnumClass.RptFileTypeEnum.Summary, True) = True Then
 
                 ' The outer join keeps a branch whose controlling code has no master row, with a
                 ' null ControllingBranchName. The inner join drops any branch whose AcNo has no

@@ -127,7 +127,7 @@ Partial Public Class clsReport4 : Inherits clsCommon
 
             ' If the report file cannot be loaded, Nothing is returned and blnData stays
             ' unchanged.
-            If report.GetReport(CReportIndex.NPA_Slab_Wise, RptFileTypeEnum.RPT_Data_File, True) Then
+            If report.GetReport(CReportIndex.NPA_Slab_Wise, RptFileTypeEnum.RPTData, True) Then
                 ' Failures setting header text are ignored, so the report is still returned with
                 ' its data.
                 Try
@@ -194,7 +194,7 @@ Partial Public Class clsReport4 : Inherits clsCommon
             End If
             ' On SQL Server the # prefix makes a session-local temporary table. Elsewhere a
             ' regular table is used, and the terminal id in its name keeps terminals apart.
-            If DBType = DataBaseTypeEnum.SQL Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 mTempTable = "#LoanOverDue" & mTerminalId
             Else
                 mTempTable = "LoanOverDue" & mTerminalId
@@ -221,7 +221,7 @@ Partial Public Class clsReport4 : Inherits clsCommon
                 Return Nothing
             End If
 
-            If report.GetReport(CReportIndex.LoanOverDue, RptFileTypeEnum.RPT_Data_File, True) Then
+            If report.GetReport(CReportIndex.LoanOverDue, RptFileTypeEnum.RPTData, True) Then
                 Try
                     CType(report.m_Report.ReportDefinition.ReportObjects("txtbrname"), TextObject).Text = gStrRepHeader
                     If mOnlyMatured Then

@@ -186,13 +186,13 @@ Partial Public Class clsReport4
             ' Any pRptType other than 0 or 1 adds no voucher-source filter.
             If pRptType = 0 Then
                 '0 : For Computerised Voucher Print
-                mStr = mStr & " and DT.VoucherTakenFrom=" & VoucherType.Computerised
+                mStr = mStr & " and DT.VoucherTakenFrom=" & VoucherTypeEnum.Computerised
             ElseIf pRptType = 1 Then
                 ' This takes whole batches that hold at least one manual voucher in the range.
                 ' Computerised entries in those batches, within the account range, print too.
                 mStr = mStr & " and DT.TDBatchNumber in " & _
                                 " (Select TDBatchNumber from " & VTrn & " where TrnDate = '" & GetDateStringForSQL(iTrnDate, False) & "' " & _
-                                " And VoucherTakenFrom=" & VoucherType.Manual & " And " & GetIsNullForSQL() & "(Status,0) <> 1 " & _
+                                " And VoucherTakenFrom=" & VoucherTypeEnum.Manual & " And " & GetIsNullForSQL() & "(Status,0) <> 1 " & _
                                 " And AcNo Between " & sAcNo & " And " & eAcNo & " )"
             End If
             ' Credits come before debits, and within each the rows are ordered by account.

@@ -90,7 +90,7 @@ Partial Public Class clsReport4
             End If
 
             tblCust.Columns.Add("CustomerNumber", GetType(String))
-            tblSaving = CustomerDA.GroupBalances(CustomerNo, TypeOfProduct.Saving)
+            tblSaving = CustomerDA.GroupBalances(CustomerNo, TypeOfProductEnum.Saving)
             ' Appends a row carrying only the customer number to the saving table. This needs a
             ' CustomerNumber column in the saving result. The row is also shown in both the main
             ' report and the saving subreport.
@@ -115,7 +115,7 @@ Partial Public Class clsReport4
                     End Try
                 Next
             End If
-            tblCurrent = CustomerDA.GroupBalances(CustomerNo, TypeOfProduct.Current)
+            tblCurrent = CustomerDA.GroupBalances(CustomerNo, TypeOfProductEnum.Current)
             If tblCurrent.Rows.Count > 0 Then
                 Dim drow As DataRow
                 For Each drow In tblCurrent.Rows
@@ -127,9 +127,9 @@ Partial Public Class clsReport4
             ' The saving and current tables are bound only after their wFund values are filled in.
             _Report.m_Report.Subreports.Item("CustGroupBal_Saving").Database.Tables(0).SetDataSource(tblSaving)
             _Report.m_Report.Subreports.Item("CustGroupBal_Current").Database.Tables(0).SetDataSource(tblCurrent)
-            tblLoan = CustomerDA.GroupBalances(CustomerNo, TypeOfProduct.Loan)
+            tblLoan = CustomerDA.GroupBalances(CustomerNo, TypeOfProductEnum.Loan)
             _Report.m_Report.Subreports.Item("CustGroupBal_Loan").Database.Tables(0).SetDataSource(tblLoan)
-            tblTermDep = CustomerDA.GroupBalances(CustomerNo, TypeOfProduct.TermDeposit)
+            tblTermDep = CustomerDA.GroupBalances(CustomerNo, TypeOfProductEnum.TermDeposit)
             _Report.m_Report.Subreports.Item("CustGroupBal_TermDep").Database.Tables(0).SetDataSource(tblTermDep)
             ' text13, text14 and text16 are the layout's header objects for bank name, title and
             ' user/terminal. Unlike the other reports, a missing object here fails the whole

@@ -257,7 +257,7 @@ Partial Public Class clsReport4
    & " and a.currencycode=at.currencycode and d.acno=a.acno and c.code = a.customernumber " _
    & " and d.authorised=1 and IsNull(d.status,0)=0 and (d.type<26 or d.type is null) " _
    & " and c.empid between " & pFromEmpCode & " and " & pToEmpCode & " " _
-   & " and a.actype between " & fromAcType & " and " & toAcType & " and d.vouchertype<>" & VoucherType.Corporate
+   & " and a.actype between " & fromAcType & " and " & toAcType & " and d.vouchertype<>" & VoucherTypeEnum.Corporate
 
                 ' A closed account (status 9) still appears if it was closed on or after pToDate.
                 Qry = Qry + " and  (isnull(a.status,0)<>9 or (isnull(a.status,0)=9" _
@@ -286,7 +286,7 @@ Partial Public Class clsReport4
                            & " a.actype=at.code and c.code = a.customernumber  and a.currencycode=at.currencycode" _
                            & " and m.acno=a.acno and m.authorised=1 and    " & GetIsNullForSQL() & "(m.status,0)=0 and (m.type<26 or m.type is null) " _
                       & " and c.empid between " & pFromEmpCode & " and " & pToEmpCode & " and a.actype between " & fromAcType & " and " & toAcType _
-                           & " and m.vouchertype<>" & VoucherType.Corporate
+                           & " and m.vouchertype<>" & VoucherTypeEnum.Corporate
 
                     ' For bank nature 10, a value date anywhere in the period is accepted.
                     ' Otherwise a monthly row counts only when its value date is null or equals

@@ -282,7 +282,7 @@ Partial Public Class clsReport5
         Catch ex As Exception
             ' Every failure, including a missing report object name, is rethrown through VstlError
             ' with g_modName.
-            Throw VstlError(ex, "", g_modName, True)
+            Throw LANVOVEXError(ex, "", g_modName, True)
         End Try
 
     End Function

@@ -83,7 +83,7 @@ Partial Public Class clsReport5
             End If
             ' The template is loaded before any query runs. If it cannot be loaded, Nothing is
             ' returned and blndata is left as the caller set it.
-            If Not objReport.GetReport(246, ENGLISHREPORT, True) Then
+            If Not objReport.GetReport(246, RptFileTypeEnum.ENGLISHREPORT, True) Then
                 getGovtReport = Nothing : Exit Function
             End If
 
@@ -263,7 +263,7 @@ Partial Public Class clsReport5
             '' No record found    
             If rsReport.Rows.Count <= 0 Then getCashRecPayReport = Nothing : Exit Function
 
-            If objReport.GetReport(9001, ENGLISHREPORT, True) Then
+            If objReport.GetReport(9001, RptFileTypeEnum.ENGLISHREPORT, True) Then
 
                 ' The cash GL account is the one configured on account type code 1 for the
                 ' requested currency.
@@ -395,7 +395,7 @@ Partial Public Class clsReport5
 
             ' Here the query runs before the template is loaded, so a missing template still costs
             ' the full query.
-            If objReport.GetReport(9012, ENGLISHREPORT, True) Then
+            If objReport.GetReport(9012, RptFileTypeEnum.ENGLISHREPORT, True) Then
                 With objReport.m_Report
                     .Database.Tables(0).SetDataSource(rsCHigh)
 

@@ -345,7 +345,7 @@ SkipAcenoFilter:
                         mSqlString.Append(" and a.acno between " & Val(stAcno) & " and " & Val(EnAcno) & " and  c.basetype between 6 and 6 " & strBrCodeWithRst & " ")
 
                     Else
-                        If getBankNature() = TypeOfBanking.Deposit_Taking_Banking Then
+                        If getBankNature() = BankNatureEnum.Deposit_Taking_Banking Then
                             mSqlString.Append(" Union All ")
                             ' Deposit-taking banks list one row per DepositMaster record, showing
                             ' the deposit's own dates under the Openingdate and ClosingDate
@@ -582,7 +582,7 @@ SkipAcSelectQry:
             AddToLog("getOpenCloseRegister", mSqlString.ToString())
             If objDataTab.Rows.Count > 0 Then
                 objDataTab2 = OpenDataTable(mSqlString2.ToString(), "", True)
-                If rptObj.GetReport(9002, RptFileTypeEnum.CrystalRRptFile, True) Then
+                If rptObj.GetReport(9002, RptFileTypeEnum.CrystalRptFile, True) Then
                     rptObj.m_Report.Database.Tables(0).SetDataSource(objDataTab)
                     ' The report template must contain a subreport named Summary.rpt with at least
                     ' one table.

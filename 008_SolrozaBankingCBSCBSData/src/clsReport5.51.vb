@@ -33,7 +33,7 @@ Partial Public Class clsReport5
         Dim tmpStrQry As String
 
         Try
-            If mProgId = eProgramID.EVBEFENLedgerStatement Then
+            If mProgId = ProgIdEnum.EVBEFENLedgerStatement Then
                 If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                     ' crdr values of 3 or less are credits and values above 3 are debits. The
                     ' opening balance is the first Balances row on or after the start date, or

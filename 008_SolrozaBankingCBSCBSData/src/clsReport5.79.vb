@@ -151,7 +151,7 @@ Inherits clsCommon
 
             ' The head office and super-controller branches see every branch. Any other branch is
             ' limited to its own accounts.
-            If (mbranchcode <> HOBRANCHCODE) And (mbranchcode <> BranchCode.SuperControllerBranch) Then
+            If (mbranchcode <> HOBRANCHCODE) And (mbranchcode <> BranchConst.SuperControllerBranch) Then
                 sCondition = sCondition & " and a.Branchcode = " & mbranchcode
             End If
 

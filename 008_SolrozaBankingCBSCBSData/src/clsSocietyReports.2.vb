@@ -60,7 +60,7 @@ Partial Public Class clsSociety
                 dt1 = OpenDataTable(mSql, "", True)
             End If
             If dt1.Rows.Count > 0 Then
-                If objCall.GetReport(CRPTID.RD_PERIODWISEDEPOSIT, CRPTTYP.RPF, True) Then
+                If objCall.GetReport(CRPTID.RD_PERIODWISEDEPOSIT, RptFileTypeEnum.RPF, True) Then
                     objCall.m_Report.Database.Tables(0).SetDataSource(dt1)
                     CType(objCall.m_Report.ReportDefinition.ReportObjects("txtBrName"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gStrRepHeader
                     CType(objCall.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Period Wise Deposit Summary As On Date  " & mworkingdate.ToString("dd/MM/yyyy")
@@ -77,7 +77,7 @@ Partial Public Class clsSociety
     Private Function GetAmount(ByVal test As DataTable, ByVal FSlab As Integer, ByVal SSlab As Integer, ByVal ID As Integer) As Double
         Dim mSql As String
         If ID = 1 Then
-            If DBType = DBTYP.MSSQLSERVER Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
 
                 mSql = " Select  count(*) as NoOfrec, sum(DepositAmount) as DepositAmount, " & _
                  "'Period ' + 0 + 'To' + 12 + 'Month' as Periodfrom depositmaster where status <> 9 " & _
@@ -85,14 +85,14 @@ Partial Public Class clsSociety
 
 
 
-            ElseIf DBType = DBTYP.ORACLE Then
+            ElseIf DBType = DataBaseTypeEnum.ORACLE Then
                 mSql = " Select  count(*) as NoOfrec, sum(DepositAmount) as DepositAmount, " & _
                 "'Period ' || 0 || 'To' || 12 || 'Month' as Periodfrom depositmaster where status <> 9 " & _
                  "and (PeriodMonth * 30 + perioddays) between 0 and 360 "
 
             End If
         Else
-            If DBType = DBTYP.MSSQLSERVER Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
 
                 mSql = " Select  count(*) as NoOfrec, sum(DepositAmount) as DepositAmount, " & _
                  "'Period ' + 0 + 'To' + 12 + 'Month' as Periodfrom depositmaster where status <> 9 " & _
@@ -102,7 +102,7 @@ Partial Public Class clsSociety
                     "'Period ' + 0 + 'To' + 12 + 'Month' as Periodfrom depositmaster where status <> 9 " & _
                      "and (PeriodMonth * 30 + perioddays) between 0 and 360 "
 
-            ElseIf DBType = DBTYP.ORACLE Then
+            ElseIf DBType = DataBaseTypeEnum.ORACLE Then
 
                 mSql = " Select  count(*) as NoOfrec, sum(DepositAmount) as DepositAmount, " & _
                 "'Period ' || 0 || 'To' || 12 || 'Month' as Periodfrom depositmaster where status <> 9 " & _
@@ -135,7 +135,7 @@ Partial Public Class clsSociety
             Dim mSql As String
 
 
-            If DBType = DBTYP.MSSQLSERVER Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
 
                 mSql = " select am.acno as number," & _
                        " am. acno,ac.name,ac.actype,am.clearbalance, " & _
@@ -149,7 +149,7 @@ Partial Public Class clsSociety
                        " Ac.Acno =am.Acno and t.basetype in(4,5) and t.code in ( " _
                        & mAcType & " )  " & _
                        " and ac.actype = t.code and status <> 9  "
-            ElseIf DBType = DBTYP.ORACLE Then
+            ElseIf DBType = DataBaseTypeEnum.ORACLE Then
 
                 mSql = " select am.acno as ""number""," & _
                      " am. acno,ac.name,ac.actype,am.clearbalance, " & _
@@ -202,7 +202,7 @@ Partial Public Class clsSociety
             End If
 
             If test.Rows.Count > 0 Then
-                If objCall.GetReport(CRPTID.RD_DCBCOMPONENTWISE, CRPTTYP.RPF, True) Then
+                If objCall.GetReport(CRPTID.RD_DCBCOMPONENTWISE, RptFileTypeEnum.RPF, True) Then
                     objCall.m_Report.Database.Tables(0).SetDataSource(test)
                     If mSummary = False Then
                         objCall.m_Report.ReportDefinition.Sections("Section3").SectionFormat.EnableSuppress = False
@@ -271,7 +271,7 @@ Partial Public Class clsSociety
             End If
             dt = OpenDataTable(mSql, "", True)
             If dt.Rows.Count > 0 Then
-                If objCall.GetReport(CRPTID.RW_PRODUCT, CRPTTYP.RPF, True) Then
+                If objCall.GetReport(CRPTID.RW_PRODUCT, RptFileTypeEnum.RPF, True) Then
                     objCall.m_Report.Database.Tables(0).SetDataSource(dt)
                     CType(objCall.m_Report.ReportDefinition.ReportObjects("txtBrName"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gStrRepHeader
                     CType(objCall.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Rate Wise Product  As On Date : " & mWorkingDate.ToString("dd/MM/yyyy")

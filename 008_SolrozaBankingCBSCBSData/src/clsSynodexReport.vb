@@ -163,7 +163,7 @@ Public Class clsSynodexReport
             If mDT.Rows.Count <= 0 Then Return Nothing
 
             'Select Report to be opened
-            If objRep.GetReport(11090, CrystalReport, True) = True Then
+            If objRep.GetReport(11090, RptFileTypeEnum.CrystalReport, True) = True Then
                 objRep.m_Report.Database.Tables(0).SetDataSource(mDT) 'To set Datasource for the Report
                 CType(objRep.m_Report.ReportDefinition.ReportObjects("txtBrName"), TextObject).Text = gStrRepHeader
                 CType(objRep.m_Report.ReportDefinition.ReportObjects("txtUser"), TextObject).Text = mUserId & " / " & mTerminalId
@@ -220,7 +220,7 @@ Public Class clsSynodexReport
             mDT = OpenDataTable(mQry, mDT, "", True)
             If mDT.Rows.Count <= 0 Then Return Nothing
             'Select Report to be opened
-            If objRep.GetReport(11091, CrystalReport, True) = True Then
+            If objRep.GetReport(11091, RptFileTypeEnum.CrystalReport, True) = True Then
                 objRep.m_Report.Database.Tables(0).SetDataSource(mDT) 'To set Datasource for the Report
                 CType(objRep.m_Report.ReportDefinition.ReportObjects("txtBrName"), TextObject).Text = gStrRepHeader
                 CType(objRep.m_Report.ReportDefinition.ReportObjects("txtUser"), TextObject).Text = mUserId & " / " & mTerminalId
@@ -292,7 +292,7 @@ Public Class clsSynodexReport
             mDT = OpenDataTable(mQry, mDT, "", True)
             If mDT.Rows.Count <= 0 Then Return Nothing
             'Select Report to be opened
-            If objRep.GetReport(11092, CrystalReport, True) = True Then
+            If objRep.GetReport(11092, RptFileTypeEnum.CrystalReport, True) = True Then
                 objRep.m_Report.Database.Tables(0).SetDataSource(mDT) 'To set Datasource for the Report
                 CType(objRep.m_Report.ReportDefinition.ReportObjects("txtBrName"), TextObject).Text = gStrRepHeader
                 CType(objRep.m_Report.ReportDefinition.ReportObjects("txtUser"), TextObject).Text = mUserId & " / " & mTerminalId
