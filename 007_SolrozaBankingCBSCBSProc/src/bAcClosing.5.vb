@@ -7,7 +7,6 @@ Imports Solroza.Banking.CBS.Enums.EnumClass
 Partial Public Class bAcClosing : Inherits BusinessCommon
 
 
-    Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc." & NameOf(bAcClosing)
     Private rsMain As DataTable = New DataTable
     Public DailyTrans As New bDailyTransactions
 

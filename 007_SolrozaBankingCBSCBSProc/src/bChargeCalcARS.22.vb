@@ -9,7 +9,6 @@ Partial Public Class bChargeCalcARS
 
 #Region "Variable Declaration"
 
-    Const gModuleName As String = "Solroza.Banking.CBS.CBSProc." & NameOf(bChargeCalcARS)
 
 
 #End Region

@@ -8,11 +8,6 @@ Imports Solroza.Banking.Localization
 Partial Public Class bChargeCalcARS
     Inherits BusinessCommon
 
-    'Error Strings
-    ''' <summary>
-    ''' Operator passed for the inter-branch permission check on non-GL accounts.
-    ''' </summary>
-    Public Property Supervisor As Short
 
 #Region "Validated the Charge Transaction "
 

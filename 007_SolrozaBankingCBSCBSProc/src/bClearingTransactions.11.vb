@@ -20,7 +20,6 @@ Imports VB = Microsoft.VisualBasic
 
 Partial Public Class bClearingTransactions
        Inherits BusinessCommon
-       Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc." & "bClearingTransactions"
 
        ''' <summary>
        ''' Derives MyTrnOption from VoucherType. Any voucher type not listed falls to Clearing.
