@@ -2724,6 +2724,7 @@ Public Class EnumClass
 
     Public Enum EnumOperationMode
         Singly
+        SingleOrAnyOne
     End Enum
 
     Public Enum EnumPenalIntCalcProcess
@@ -6018,6 +6019,9 @@ Public Class EnumClass
         Debit
         AccountClosed
         CVT
+        RecordedInt
+        PayChq
+        InterestAccrued
     End Enum
 
     Public Enum VoucherTypesEnum
@@ -6843,6 +6847,378 @@ Public Class EnumClass
     Public Enum YesNoEnum
         No = 0
         Yes = 1
+    End Enum
+
+    ' Enums that 007 files name without the EnumClass prefix (through Imports ...EnumClass); members as
+    ' the callers use them (issue 14).
+    Public Enum EnIbcStatus
+        IBCModified
+        IBCBookSupAuth
+        IBCChqReceived
+        IBCChqRealised
+        IBCChqReturned
+        IBCChqRemitted
+        IBCChqRemitAuth
+        IBCReturned
+        IBCReturnAuth
+        IBCAccepted
+    End Enum
+
+    Public Enum enumPinTypes
+        TrnPin
+        TrnPin2
+        MobBankPin
+        MobTrnPin1
+        MobTrnPin2
+    End Enum
+
+    Public Enum enuVoucherType
+        VchInterestCredit
+        VchPenalInterest
+        VchTermAcDebitInterest
+        VchInterestRealisation
+        InterestType
+    End Enum
+
+    Public Enum eAuthorised
+        Pending
+        notAuthorised
+        Authorised
+        correction
+        closingAuthorisation
+    End Enum
+
+    Public Enum BCPOStatus
+        Remitted
+        Paid
+        Stop_Payment
+        Duplicate_Issued
+        Revalidated
+    End Enum
+
+    Public Enum EnumAuthorisationStatus
+        Auth_Reversed
+        Auth_Modify
+        Auth_Authorised
+        UnAuthorised
+    End Enum
+
+    Public Enum ChequeStatus
+        Paid
+        Cleared
+        Lost
+        Unpaid
+    End Enum
+
+    Public Enum TypeOfAccount
+        LoanAccount
+        OperativeAccount
+        SBAccount
+        Receipts_Payments
+        TTAccount
+    End Enum
+
+    Public Enum OBCBaseType
+        InwBaseType
+        BaseType
+        BuyerBaseType
+        OBCParty
+    End Enum
+
+    Public Enum DBTrnTypeEnum
+        Debit_PayableAccount
+        Trsf_From_Party_Ac
+        Receipt_By_Cash
+    End Enum
+
+    Public Enum ProvisionBase
+        Interest
+        UnSecurity
+        Principal
+    End Enum
+
+    Public Enum EnumProvisionType
+        ProvisionOnInterest
+        ProvisionOnSecured
+        ProvisionOnUnsecured
+    End Enum
+
+    Public Enum EnOCCStatus
+        Returned
+        Closed
+        Lost
+    End Enum
+
+    Public Enum OBCStatus
+        OBCStatusTranferred
+        OBCStatusRealised
+        OBCStatusClosed
+    End Enum
+
+    Public Enum iBase
+        enuICC
+        enuIBC
+    End Enum
+
+    Public Enum GetTransType
+        Interest_Debit_Applied
+        Transfer_to_Applied_Accounts
+    End Enum
+
+    Public Enum enuTrnType
+        TrnTypeInterestApply
+        TrnTypeContra
+    End Enum
+
+    Public Enum AccountTrnTypeEnum
+        Accumulated
+        Interest
+    End Enum
+
+    Public Enum EnumAuthorise
+        Authorised
+        NotAuthorised
+    End Enum
+
+    Public Enum EnumAcInfo
+        Open
+        Allocated
+    End Enum
+
+    Public Enum NPAReason
+        EffectiveDateOfAcquiNPAAcSoldOn
+        DailyBasis
+    End Enum
+
+    Public Enum Boolean_Dr_Cr
+        CR
+        DR
+    End Enum
+
+    Public Enum DrInterestIndicator
+        ComputeInterestOnPerfectAssets
+        DoNotComputeInterest
+    End Enum
+
+    Public Enum NPANature
+        NPAInterestProvision
+        NPAPrincipalProvision
+    End Enum
+
+    Public Enum AccountType
+        AdvancesAc
+        LoanAccount
+    End Enum
+
+    Public Enum EnumNPACode
+        NPA1
+        NPA2
+    End Enum
+
+    Public Enum TrnTypes
+        AmortiseInterestWithChargeCutting
+        OCCDiffInterest
+        Transfer
+        NewLoanLedgerfees
+    End Enum
+
+    Public Enum eValidationMode
+        WithKey
+        ForDelete
+    End Enum
+
+    Public Enum TranType
+        AccountDebited
+        AccountCredited
+    End Enum
+
+    Public Enum OCCOBCBaseType
+        OCCOBCBaseType_SightBills
+        OCCOBCBaseType_BillsForDiscount
+    End Enum
+
+    Public Enum enOBCAccounts
+        OBCAccountsBillPurchase
+        OBCAccountsBillDiscount
+    End Enum
+
+    Public Enum EnOBCDrCr
+        DE
+        CI
+    End Enum
+
+    Public Enum SpaceEnum
+        OBC
+        CHN
+    End Enum
+
+    Public Enum enumBaseType
+        BasePOD
+        BaseTermDeposit
+    End Enum
+
+    Public Enum TransType
+        Contra
+        PurchaseOfDemandDraft
+        TransferWithdraw
+    End Enum
+
+    Public Enum enumUserTypes
+        IBBank
+    End Enum
+
+    Public Enum enumEBankAvailability
+        Allowed
+    End Enum
+
+    Public Enum TransactionNature
+        Credit
+    End Enum
+
+    Public Enum enuTransactionType
+        AutoJV
+    End Enum
+
+    Public Enum LimitProcessAgainst
+        Securityline
+    End Enum
+
+    Public Enum enumBaseRBI
+        Clean
+    End Enum
+
+    Public Enum eStatus
+        Closed
+    End Enum
+
+    Public Enum eAccountInspectionType
+        PendingForInspection
+    End Enum
+
+    Public Enum BaseTypes
+        Savings
+        Current
+        Minor
+        OverDraftCash
+        CC
+        BankGuarantee
+        Loans
+        DailyDeposits
+        Customer
+        GLPL
+        Loan
+    End Enum
+
+    Public Enum TableNames
+        LoanRebate
+    End Enum
+
+    Public Enum VoucherNumbers
+        LoanRebate
+    End Enum
+
+    Public Enum eAccountBaseType
+        eInventoryBaseType
+        eDepositBaseType
+        Loan
+    End Enum
+
+    Public Enum InterestCalcType
+        FD
+    End Enum
+
+    Public Enum InterestPaymentRestFD
+        Monthly
+    End Enum
+
+    Public Enum EnumInstrumentType
+        DailyTransactions
+    End Enum
+
+    Public Enum EnumDataUpdate
+        Insert_
+    End Enum
+
+    Public Enum EnumProcess
+        Completed
+    End Enum
+
+    Public Enum Boolean_Int
+        [True]
+    End Enum
+
+    Public Enum EnumIntIndicator
+        DOTRENDATE_INTJV
+    End Enum
+
+    Public Enum TrnTypeGroup
+        BillsType
+    End Enum
+
+    Public Enum PostingModule
+        OCC
+    End Enum
+
+    Public Enum eGeneralStatus
+        Closed
+    End Enum
+
+    Public Enum eAccountType
+        Deposit
+        Loan
+        Cash
+        TermDeposit
+        ID_LOAN_ACCOUNT
+        ID_CC_ACCOUNT
+        eLoans
+        eCurrentAndSavings
+        ePayorder
+        Saving
+        eGLPL
+        eDeposits
+        eLocker
+        ACCOUNT_TYPE_CASHCREDIT
+        ACCOUNT_TYPE_LOANS
+    End Enum
+
+    Public Enum DataTransferFromClass
+        FromOtherClass
+    End Enum
+
+    Public Enum iPay
+        ddOnPressrdPay
+    End Enum
+
+    Public Enum IncomeLekageCategory
+        ChargesSaved
+    End Enum
+
+    Public Enum OBCAuthoType
+        OBCAuthoType_Supervised
+    End Enum
+
+    Public Enum ChannelEnum
+        Normal
+    End Enum
+
+    Public Enum VouEnum
+        OBC_VCH_CLEAR
+    End Enum
+
+    Public Enum InstrumentType
+        SystemGenerated
+    End Enum
+
+    Public Enum enumModId
+        Occ
+    End Enum
+
+    Public Enum enumBankNatureCode
+        BankNatureCode
+    End Enum
+
+    Public Enum BillType
+        OutStandingType
     End Enum
 
 End Class

@@ -1442,16 +1442,16 @@ Public Class bIBUserMaster
             objData = New dIBUserMaster
 
 
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.NewDataMode Then
+            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord("")
             End If
 
-            If UpdateMode = DataUpdateEnum.NewDataMode Then
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 rsMain.Rows.Add(rsMain.NewRow())
             End If
 
-            If (UpdateMode = DataUpdateEnum.EditMode And (Pin <> "" Or TPin <> "")) Then
+            If (UpdateMode = EnumClass.DataUpdateEnum.Update And (Pin <> "" Or TPin <> "")) Then
                 Dim objoldFunctions As New oldFunctions
 
                 strOldPin = IIf(IsDBNull(rsMain.Rows(0).Item("Pin")), "", rsMain.Rows(0).Item("Pin"))
@@ -1641,9 +1641,9 @@ Public Class bIBUserMaster
                                        Optional ByVal pProviderId As Short = 0,
                                        Optional ByVal pSMSPwdRequired As Short = 0,
                                        Optional ByVal pEBankAllowed As Short = enumEBankAvailability.Allowed,
-                                       Optional ByVal pThumbImpressionReq As Short = enumBioImpression.Yes,
-                                       Optional ByVal pSecurityQuestionReq As Short = enumSecurityQuestion.Yes,
-                                       Optional ByVal pImageCaptchaReq As Short = enumImageCaptcha.Yes,
+                                       Optional ByVal pThumbImpressionReq As Short = EnumClass.YesNoEnum.Yes,
+                                       Optional ByVal pSecurityQuestionReq As Short = EnumClass.YesNoEnum.Yes,
+                                       Optional ByVal pImageCaptchaReq As Short = EnumClass.YesNoEnum.Yes,
                                        Optional ByVal pAllowAddressType As Short = 0) As Boolean
 
         Const Procname As String = "UpdateCustIBPrefID"

@@ -32,12 +32,12 @@ Partial Public Class bIntApply
                     mRoundOff = IIf(IsDBNull(dr.Item("CreditInterestRoundOff")), 0, dr.Item("CreditInterestRoundOff"))
                     vnDTAmount = RoundOff(vnDTAmount, mRoundOff)
                     vnBrNormalCr += vnDTAmount
-                    vnDTCrDr = TransactionTypeEnum.Cr
+                    vnDTCrDr = EnumClass.CrDrEnum.Credit
                     vsDTParticular = "Accumulated Cr. Int. "
                     vnDTAcNo = rsAc.Item(i).Item("AcNo")
                     vnDTTrnType = AccountTrnTypeEnum.Accumulated
                     vnDTBrCode = rsAc.Item(i).Item("BranchCode")
-                    vnDTVchType = VoucherTypeEnum.InterestAccrued
+                    vnDTVchType = EnumClass.VoucherTypeEnum.InterestAccrued
                     sSaveDailyTrn()
                 End If
             Next
@@ -133,12 +133,12 @@ Partial Public Class bIntApply
                         If mBankNature = EnumClass.BankNatureEnum.Cooperative Then
                             drAcMst("DrAppliedAmt") = vnDTAmount
                         End If
-                        vnDTCrDr = TransactionTypeEnum.Dr
+                        vnDTCrDr = EnumClass.CrDrEnum.Debit
                         vsDTParticular = "Normal Dr. Interest Apply Voucher"
                         vnDTAcNo = drAcMst("AcNo")
                         vnDTTrnType = AccountTrnTypeEnum.Accumulated
                         vnDTBrCode = drAcMst("BranchCode")
-                        vnDTVchType = VoucherTypeEnum.RecordedInt
+                        vnDTVchType = EnumClass.VoucherTypeEnum.RecordedInt
 
                         If (mBankNature = EnumClass.BankNatureEnum.PACs Or oldodint = 1) And (applyintattrn = 1) And (mIntGenForPayRecVchr = 1) Then
                         Else
@@ -146,11 +146,11 @@ Partial Public Class bIntApply
                         End If
 
 
-                        vnDTCrDr = TransactionTypeEnum.Cr
+                        vnDTCrDr = EnumClass.CrDrEnum.Credit
                         vnDTAcNo = drAcType("InterestReceivedAccount")
                         vnDTTrnType = AccountTrnTypeEnum.Accumulated
                         vnDTBrCode = drAcMst("BranchCode")
-                        vnDTVchType = VoucherTypeEnum.PayChq 'Payment
+                        vnDTVchType = EnumClass.VoucherTypeEnum.PayChq 'Payment
                         ' This jumps past the credit leg to the interest received account. Control
                         ' always reaches the interest posting at skippingmsg.
                         If (mBankNature = EnumClass.BankNatureEnum.PACs Or oldodint = 1) And (applyintattrn = 1) And (mIntGenForPayRecVchr = 1) Then
@@ -186,7 +186,7 @@ skippingmsg:
                             vsDTParticular = "Ind7 Interest"
                             If mBankNature = EnumClass.BankNatureEnum.CoopBank Then vsDTParticular = "OD Interest"
                         End If
-                        vnDTCrDr = TransactionTypeEnum.Dr
+                        vnDTCrDr = EnumClass.CrDrEnum.Debit
                         vnDTAcNo = drAcMst("AcNo")
                         vnDTTrnType = AccountTrnTypeEnum.Interest
                         vnDTBrCode = drAcMst("BranchCode")
@@ -220,7 +220,7 @@ skippingmsg:
                                 vsDTParticular = "Ind7 Interest"
                                 If mBankNature = EnumClass.BankNatureEnum.CoopBank Then vsDTParticular = "OD Interest"
                             End If
-                            vnDTCrDr = TransactionTypeEnum.Dr
+                            vnDTCrDr = EnumClass.CrDrEnum.Debit
                             vnDTAcNo = drAcMst("AcNo")
                             vnDTTrnType = AccountTrnTypeEnum.Interest
                             vnDTBrCode = drAcMst("BranchCode")
@@ -256,18 +256,18 @@ skippingmsg:
                                     drAcMst("PnlAppliedAmt") = vnDTAmount
                                 End If
                                 vsDTParticular = "Penal Interest Voucher"
-                                vnDTCrDr = TransactionTypeEnum.Dr
+                                vnDTCrDr = EnumClass.CrDrEnum.Debit
                                 vnDTAcNo = drAcMst("AcNo")
-                                vnDTVchType = VoucherTypeEnum.PayChq
+                                vnDTVchType = EnumClass.VoucherTypeEnum.PayChq
 
                                 If (mBankNature = EnumClass.BankNatureEnum.PACs Or oldodint = 1) And (applyintattrn = 1) And (mIntGenForPayRecVchr = 1) Then
                                 Else
                                     sSaveDailyTrn()
                                 End If
 
-                                vnDTCrDr = TransactionTypeEnum.Cr
+                                vnDTCrDr = EnumClass.CrDrEnum.Credit
                                 vnDTAcNo = drAcType("PenalInterestAccount")
-                                vnDTVchType = VoucherTypeEnum.PayChq 'Payment
+                                vnDTVchType = EnumClass.VoucherTypeEnum.PayChq 'Payment
 
 
                                 ' This skips the credit leg to the penal interest account. Control
@@ -286,7 +286,7 @@ skippingmsgagain:           vnDTAmount = IIf(IsDBNull(drAcMst("PenalInterest")),
                             mRoundOff = IIf(IsDBNull(dr.Item("DebitInterestRoundOff")), 0, dr.Item("DebitInterestRoundOff"))
                             vnDTAmount = RoundOff(vnDTAmount, mRoundOff)
                             vnBrInd7Penal += vnDTAmount
-                            vnDTCrDr = TransactionTypeEnum.Dr
+                            vnDTCrDr = EnumClass.CrDrEnum.Debit
                             vsDTParticular = "Penal Ind7 Interest"
                             If mBankNature = EnumClass.BankNatureEnum.CoopBank Then vsDTParticular = "Extra Interest"
                             vnDTAcNo = drAcMst("AcNo")

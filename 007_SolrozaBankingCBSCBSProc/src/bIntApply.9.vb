@@ -129,21 +129,21 @@ Partial Public Class bIntApply
                                         If vnSubItem = 1 And vnItem = 0 Then
                                             If vChkDr = True Then
                                                 vsDTParticular = " Cr. to multiple Ac  "
-                                                vnDTCrDr = enuDrCr.Credit
+                                                vnDTCrDr = EnumClass.CrDrEnum.Credit
                                                 vnDTAcNo = drAcMst("AcNo")
                                             Else
-                                                vnDTCrDr = enuDrCr.Credit
+                                                vnDTCrDr = EnumClass.CrDrEnum.Credit
                                                 vnDTAcNo = drAcMst("AcNo")
                                                 vsDTParticular = " Dr. to multiple Ac  "
                                             End If
                                             vnDTAmount = vnTotIntPct
                                         Else
                                             If vChkDr = True Then
-                                                vnDTCrDr = enuDrCr.Debit
+                                                vnDTCrDr = EnumClass.CrDrEnum.Debit
                                                 vnDTAcNo = arIntPaidAc(vnItem)
                                                 vsDTParticular = " Dr. -  multiple Ac  "
                                             Else
-                                                vnDTCrDr = enuDrCr.Credit
+                                                vnDTCrDr = EnumClass.CrDrEnum.Credit
                                                 vnDTAcNo = arIntPaidAc(vnItem)
                                                 vsDTParticular = " Cr. -  multiple Ac  "
                                             End If

@@ -309,7 +309,7 @@ Public Function InsertUpdateRecord(ByRef UpdateMode As _
 			DBO = New dLotteryGeneration
 			
 			''''''Create a row for this object if needed, else, get the data from Db
-			If rsMain Is Nothing OrElse UpdateMode = DataUpdateEnum.Add Then
+			If rsMain Is Nothing OrElse UpdateMode = EnumClass.DataUpdateEnum.Insert Then
 					rsMain = New DataTable
 					' This gives rsMain its columns. If a row does come back for key 0,
 					' FillProperties overwrites the values the caller set, and FillRs later
@@ -317,7 +317,7 @@ Public Function InsertUpdateRecord(ByRef UpdateMode As _
 					GetRecord(0)
 			End If
 
-			If UpdateMode = DataUpdateEnum.Add Then 
+			If UpdateMode = EnumClass.DataUpdateEnum.Insert Then 
 					rsMain.Rows.Add(rsMain.NewRow)
 			End If
 			
@@ -408,7 +408,7 @@ Public Function GenerateLotteries(ByVal pFromDate As Date, ByVal pToDate As Date
 							
 							' A failed insert raises no message and does not stop the loop.
 							' The run still returns True.
-							If Me.InsertUpdateRecord(DataUpdateEnum.Add) Then
+							If Me.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert) Then
 								RaiseEvent FlashTicketMessage(String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1074"), Me.Acno, Me.TicketNumber))
 							End If
 							

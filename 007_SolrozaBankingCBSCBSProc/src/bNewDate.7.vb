@@ -347,7 +347,7 @@ ERR_PROC:
             .OpeningBalance = 0
             .AcType = lngNPAAcType
             .BaseType = lngBaseType
-            .OperationMode = EnumOperationMode.SingleOrAnyOne
+            .OperationMode = EnumClass.EnumOperationMode.SingleOrAnyOne
             .OperatorID = pOpr
             .Supervisor = pOpr
             .Status = EnumAcInfo.Allocated

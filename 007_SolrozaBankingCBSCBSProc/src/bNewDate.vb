@@ -45,6 +45,7 @@ Partial Public Class bNewDate
     Public WorkingDate As Date
     Public LastDate As Date
 
+    Public Delegate Sub ProcessEventHandler(ByVal Message As String, ByVal CurrentRecord As Integer, ByVal TotalRecords As Integer)
     Public Event Process As ProcessEventHandler
 
     Public Sub TransferIntoAccount()

@@ -303,11 +303,11 @@ Partial Public Class bNpaCal
                             ' For document renewal, base types 3/4 and 5 both measure from the
                             ' document renewal date, falling back to the opening date when it is
                             ' empty.
-                            If (intBaseType = 3 Or intBaseType = 4) And objNPARsn.AdvApply = YesNoEnum.Yes Then
+                            If (intBaseType = 3 Or intBaseType = 4) And objNPARsn.AdvApply = EnumClass.YesNoEnum.Yes Then
                                 dteReasonDate = IIf(IsDBNull(dtNPAAccount.Rows(0)("DocRenDate")) = True, dtOpeningDate, dtNPAAccount.Rows(0)("DocRenDate"))
                                 Prd = DateDiff("d", dteReasonDate, ProjectionDate)
                                 blnProvisionApplicable = True
-                            ElseIf intBaseType = 5 And objNPARsn.LoanApply = YesNoEnum.Yes Then
+                            ElseIf intBaseType = 5 And objNPARsn.LoanApply = EnumClass.YesNoEnum.Yes Then
                                 dteReasonDate = IIf(IsDBNull(dtNPAAccount.Rows(0)("DocRenDate")) = True, dtOpeningDate, dtNPAAccount.Rows(0)("DocRenDate"))
                                 Prd = DateDiff("d", dteReasonDate, ProjectionDate)
                                 blnProvisionApplicable = True
@@ -442,11 +442,11 @@ Partial Public Class bNpaCal
 
                             ' For limit renewal, base types 3/4 and 5 both measure from the limit
                             ' renewal date, falling back to the opening date.
-                            If (intBaseType = 3 Or intBaseType = 4) And objNPARsn.AdvApply = YesNoEnum.Yes Then
+                            If (intBaseType = 3 Or intBaseType = 4) And objNPARsn.AdvApply = EnumClass.YesNoEnum.Yes Then
                                 dteReasonDate = IIf(IsDBNull(dtNPAAccount.Rows(0)("LimitRenDate")) = True, dtOpeningDate, dtNPAAccount.Rows(0)("LimitRenDate"))
                                 Prd = DateDiff("d", dteReasonDate, ProjectionDate)
                                 blnProvisionApplicable = True
-                            ElseIf intBaseType = 5 And objNPARsn.LoanApply = YesNoEnum.Yes Then
+                            ElseIf intBaseType = 5 And objNPARsn.LoanApply = EnumClass.YesNoEnum.Yes Then
                                 dteReasonDate = IIf(IsDBNull(dtNPAAccount.Rows(0)("LimitRenDate")) = True, dtOpeningDate, dtNPAAccount.Rows(0)("LimitRenDate"))
                                 Prd = DateDiff("d", dteReasonDate, ProjectionDate)
                                 blnProvisionApplicable = True
@@ -579,11 +579,11 @@ Partial Public Class bNpaCal
 
                             ' Overdue instalments are measured only for base type 5. Base types 3
                             ' and 4 always leave Prd at 0 and the reason unapplied.
-                            If (intBaseType = 3 Or intBaseType = 4) And objNPARsn.AdvApply = YesNoEnum.Yes Then
+                            If (intBaseType = 3 Or intBaseType = 4) And objNPARsn.AdvApply = EnumClass.YesNoEnum.Yes Then
                                 Prd = DateDiff("m", strOpeningDate, ProjectionDate)
                                 Prd = 0
                                 blnProvisionApplicable = False
-                            ElseIf intBaseType = 5 And objNPARsn.LoanApply = YesNoEnum.Yes Then
+                            ElseIf intBaseType = 5 And objNPARsn.LoanApply = EnumClass.YesNoEnum.Yes Then
 
                                 Dim lngOIDueInst As Long
                                 Dim lngOIPaidDueInst As Long
@@ -799,10 +799,10 @@ Partial Public Class bNpaCal
                             ' interest pending from 1 Mar, a first instalment on 1 Apr and a
                             ' projection date of 15 May, this gives 44 days; a first instalment
                             ' after 15 May gives 0.
-                            If (intBaseType = 3 Or intBaseType = 4) And objNPARsn.AdvApply = YesNoEnum.Yes Then
+                            If (intBaseType = 3 Or intBaseType = 4) And objNPARsn.AdvApply = EnumClass.YesNoEnum.Yes Then
                                 Prd = DateDiff("d", strOpeningDate, ProjectionDate)
                                 blnProvisionApplicable = True
-                            ElseIf intBaseType = 5 And objNPARsn.LoanApply = YesNoEnum.Yes Then
+                            ElseIf intBaseType = 5 And objNPARsn.LoanApply = EnumClass.YesNoEnum.Yes Then
 
                                 Dim dteOverDueSinceDate As Date
 
@@ -946,12 +946,12 @@ AA:
                             ' Excess drawing power is measured only for base types 3 and 4, from
                             ' the TOD date; base type 5 never applies. A missing TOD date reads as
                             ' Nothing, so Prd stays 0 while the reason still counts as applicable.
-                            If (intBaseType = 3 Or intBaseType = 4) And objNPARsn.AdvApply = YesNoEnum.Yes Then
+                            If (intBaseType = 3 Or intBaseType = 4) And objNPARsn.AdvApply = EnumClass.YesNoEnum.Yes Then
                                 If IsDate(dtTODDate) And dtTODDate <> Nothing Then
                                     Prd = DateDiff("d", dtTODDate, ProjectionDate)
                                 End If
                                 blnProvisionApplicable = True
-                            ElseIf intBaseType = 5 And objNPARsn.LoanApply = YesNoEnum.Yes Then
+                            ElseIf intBaseType = 5 And objNPARsn.LoanApply = EnumClass.YesNoEnum.Yes Then
                                 Prd = 0
                                 blnProvisionApplicable = False
                             End If
@@ -1075,11 +1075,11 @@ AA:
 
                             Prd = 0
 
-                            If (intBaseType = 3 Or intBaseType = 4) And objNPARsn.AdvApply = YesNoEnum.Yes And Not IsDBNull(dtNPAAccount.Rows(0)("stockrendate")) Then
+                            If (intBaseType = 3 Or intBaseType = 4) And objNPARsn.AdvApply = EnumClass.YesNoEnum.Yes And Not IsDBNull(dtNPAAccount.Rows(0)("stockrendate")) Then
                                 dteReasonDate = dtNPAAccount.Rows(0)("stockrendate")
                                 Prd = DateDiff("d", dteReasonDate, ProjectionDate)
                                 blnProvisionApplicable = True
-                            ElseIf intBaseType = 5 And objNPARsn.LoanApply = YesNoEnum.Yes And Not IsDBNull(dtNPAAccount.Rows(0)("stockrendate")) Then
+                            ElseIf intBaseType = 5 And objNPARsn.LoanApply = EnumClass.YesNoEnum.Yes And Not IsDBNull(dtNPAAccount.Rows(0)("stockrendate")) Then
                                 dteReasonDate = dtNPAAccount.Rows(0)("stockrendate")
                                 Prd = DateDiff("d", dteReasonDate, ProjectionDate)
                                 blnProvisionApplicable = True
@@ -1201,10 +1201,10 @@ AA:
 
                             ' Both base-type branches measure from the last receivable date, which
                             ' is the working date when none is recorded.
-                            If (intBaseType = 3 Or intBaseType = 4) And objNPARsn.AdvApply = YesNoEnum.Yes Then
+                            If (intBaseType = 3 Or intBaseType = 4) And objNPARsn.AdvApply = EnumClass.YesNoEnum.Yes Then
                                 Prd = DateDiff("d", dtLastReceivableRecDate, ProjectionDate)
                                 blnProvisionApplicable = True
-                            ElseIf intBaseType = 5 And objNPARsn.LoanApply = YesNoEnum.Yes Then
+                            ElseIf intBaseType = 5 And objNPARsn.LoanApply = EnumClass.YesNoEnum.Yes Then
                                 Prd = DateDiff("d", dtLastReceivableRecDate, ProjectionDate)
                                 blnProvisionApplicable = True
                             End If
@@ -1324,12 +1324,12 @@ AA:
 
                             Prd = 0
 
-                            If (intBaseType = 3 Or intBaseType = 4) And objNPARsn.AdvApply = YesNoEnum.Yes Then
+                            If (intBaseType = 3 Or intBaseType = 4) And objNPARsn.AdvApply = EnumClass.YesNoEnum.Yes Then
                                 If IsDate(dtLastCrTrnDate) And dtLastCrTrnDate <> Nothing Then
                                     Prd = DateDiff("d", dtLastCrTrnDate, ProjectionDate)
                                 End If
                                 blnProvisionApplicable = True
-                            ElseIf intBaseType = 5 And objNPARsn.LoanApply = YesNoEnum.Yes Then
+                            ElseIf intBaseType = 5 And objNPARsn.LoanApply = EnumClass.YesNoEnum.Yes Then
                                 If IsDate(dtTODDate) And dtLastCrTrnDate <> Nothing Then
                                     Prd = DateDiff("d", dtLastCrTrnDate, ProjectionDate)
                                 End If
@@ -1453,12 +1453,12 @@ AA:
 
                         Prd = 0
 
-                        If (intBaseType = 3 Or intBaseType = 4) And objNPARsn.AdvApply = YesNoEnum.Yes Then
+                        If (intBaseType = 3 Or intBaseType = 4) And objNPARsn.AdvApply = EnumClass.YesNoEnum.Yes Then
                             ' The NPA date falls back to the opening date when it is empty.
                             dteReasonDate = IIf(IsDBNull(dtNPAAccount.Rows(0)("NPADAte")) = True, dtOpeningDate, dtNPAAccount.Rows(0)("NPADAte"))
                             Prd = DateDiff("d", dteReasonDate, ProjectionDate)
                             blnProvisionApplicable = True
-                        ElseIf intBaseType = 5 And objNPARsn.LoanApply = YesNoEnum.Yes Then
+                        ElseIf intBaseType = 5 And objNPARsn.LoanApply = EnumClass.YesNoEnum.Yes Then
                             dteReasonDate = IIf(IsDBNull(dtNPAAccount.Rows(0)("NPADAte")) = True, dtOpeningDate, dtNPAAccount.Rows(0)("NPADAte"))
                             Prd = DateDiff("d", dteReasonDate, ProjectionDate)
                             blnProvisionApplicable = True
@@ -1638,7 +1638,7 @@ AA:
                 If NPACode <> intCurrentNPACode Then
                     If Not blnProjection Then
                         If objNPAMRec.GetCurrentNPAAcDetails(pAcno) Then
-                            objNPAMRec.IsReversed = YesNoEnum.Yes
+                            objNPAMRec.IsReversed = EnumClass.YesNoEnum.Yes
                             objNPAMRec.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                         End If
 
@@ -1660,8 +1660,8 @@ AA:
                             .NpaReasion11 = IIf(blnCreditTrn = True, 1, 0)
                             .OperatorID = pOpr
                             .Status = 2
-                            .IsReversed = YesNoEnum.No
-                            .IsFromMovement = YesNoEnum.Yes
+                            .IsReversed = EnumClass.YesNoEnum.No
+                            .IsFromMovement = EnumClass.YesNoEnum.Yes
                             .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                         End With
                         ' For SSBL, interest treatment changes when the code crosses
@@ -1729,7 +1729,7 @@ AA:
                         ' holding both rows is passed to one save call.
                         dtNPAAcMast = objNPAProMstr.GetCurrentNPAAcDetailsForProjection(pAcno)
                         If dtNPAAcMast.Rows.Count > 0 Then
-                            dtNPAAcMast.Rows(0)("IsReversed") = YesNoEnum.Yes
+                            dtNPAAcMast.Rows(0)("IsReversed") = EnumClass.YesNoEnum.Yes
                         End If
                         Dim dtrow As DataRow
 
@@ -1795,7 +1795,7 @@ AA:
 
                         dtrow("Operator") = pOpr
                         dtrow("Status") = 2
-                        dtrow("IsReversed") = YesNoEnum.No
+                        dtrow("IsReversed") = EnumClass.YesNoEnum.No
 
                         objNPAProMstr.InsertUpdateRecordForProjection(dtNPAAcMast)
 
@@ -1944,7 +1944,7 @@ AA:
                         ' Interest provision = pending interest × interest rate ÷ 100, rounded to
                         ' two places. It is booked only when the matched row marks the account as
                         ' NPA. For example, 25000 pending at a rate of 10 gives 2500.00.
-                        If IntInd3PendingSoFar * dblNPAProRatedPer / 100 > 0 And intMarkAsNPA = YesNoEnum.Yes Then
+                        If IntInd3PendingSoFar * dblNPAProRatedPer / 100 > 0 And intMarkAsNPA = EnumClass.YesNoEnum.Yes Then
                             With objNPAProv
                                 .Acno = pAcno
                                 .DateofCalculation = pWorkingDate
@@ -1957,8 +1957,8 @@ AA:
                                 .NetAmount = .Provision
                                 .OperatorID = pOpr
                                 .Status = 2
-                                .IsReversed = YesNoEnum.No
-                                .ToGenerateVoucher = YesNoEnum.Yes
+                                .IsReversed = EnumClass.YesNoEnum.No
+                                .ToGenerateVoucher = EnumClass.YesNoEnum.Yes
 
                                 dblProvOnDI = .Provision
 
@@ -1969,7 +1969,7 @@ AA:
                         ' intInstallmentPrincipalProvision holds PrinProvOn from the last
                         ' non-standard parameter row read by whichever of reasons 1 to 11 ran
                         ' last.
-                        If intInstallmentPrincipalProvision = YesNoEnum.Yes Then
+                        If intInstallmentPrincipalProvision = EnumClass.YesNoEnum.Yes Then
 
                             ' This splits a debit balance against its security. An unsecured part
                             ' exists only when the debit exceeds the security value, and it is
@@ -2012,8 +2012,8 @@ AA:
                                     .NetAmount = .Provision
                                     .OperatorID = pOpr
                                     .Status = 1
-                                    .IsReversed = YesNoEnum.No
-                                    .ToGenerateVoucher = YesNoEnum.Yes
+                                    .IsReversed = EnumClass.YesNoEnum.No
+                                    .ToGenerateVoucher = EnumClass.YesNoEnum.Yes
 
                                     dblProvOnSecuredPrin = .Provision
 
@@ -2037,8 +2037,8 @@ AA:
                                     .NetAmount = .Provision
                                     .OperatorID = pOpr
                                     .Status = 1
-                                    .IsReversed = YesNoEnum.No
-                                    .ToGenerateVoucher = YesNoEnum.Yes
+                                    .IsReversed = EnumClass.YesNoEnum.No
+                                    .ToGenerateVoucher = EnumClass.YesNoEnum.Yes
 
                                     dblProvOnSecuredPrin += .Provision
 
@@ -2058,7 +2058,7 @@ AA:
                             Else
                                 dblProvOnSecuredPrin = (Math.Abs(dblClearBal) - IntInd3PendingSoFar) * dblNPAProRatedAmt / 100
                             End If
-                            If (dblProvOnSecuredPrin > 0) And (intMarkAsNPA = YesNoEnum.Yes Or (GetBankNature() = 15 OrElse GetBankNature() = 14)) Then
+                            If (dblProvOnSecuredPrin > 0) And (intMarkAsNPA = EnumClass.YesNoEnum.Yes Or (GetBankNature() = 15 OrElse GetBankNature() = 14)) Then
                                 With objNPAProv
                                     .Acno = pAcno
                                     .DateofCalculation = pWorkingDate
@@ -2073,8 +2073,8 @@ AA:
                                     .NetAmount = .Provision
                                     .OperatorID = pOpr
                                     .Status = 2
-                                    .IsReversed = YesNoEnum.No
-                                    .ToGenerateVoucher = YesNoEnum.Yes
+                                    .IsReversed = EnumClass.YesNoEnum.No
+                                    .ToGenerateVoucher = EnumClass.YesNoEnum.Yes
 
                                     dblProvOnSecuredPrin = .Provision
 
@@ -2087,7 +2087,7 @@ AA:
 
                     ' When the matched row marks the account as NPA, the debit interest indicator
                     ' passed on is 3, whatever the row's DrIntIndicator said.
-                    If intMarkAsNPA = YesNoEnum.Yes Then
+                    If intMarkAsNPA = EnumClass.YesNoEnum.Yes Then
                         PrevIntIndicator = 3
                     End If
 
@@ -2133,7 +2133,7 @@ AA:
                 If Not blnProjection Then
                     With objNPAMRec
                         If .GetCurrentNPAAcDetails(pAcno) Then
-                            .IsReversed = YesNoEnum.Yes
+                            .IsReversed = EnumClass.YesNoEnum.Yes
                             .NormalDate = pWorkingDate
                             .InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                         End If
@@ -2178,7 +2178,7 @@ AA:
                     If dtNPAAcMast.Rows.Count > 0 Then
                         Dim dtrow As DataRow
                         dtrow = dtNPAAcMast.Rows(0)
-                        dtrow("IsReversed") = YesNoEnum.Yes
+                        dtrow("IsReversed") = EnumClass.YesNoEnum.Yes
                         dtrow("NormalDate") = pWorkingDate
 
                         objNPAProMstr.InsertUpdateRecordForProjection(dtNPAAcMast)

@@ -64,7 +64,6 @@ Partial Public Class bNpaCal
     ''' Handlers get the account number and run synchronously on the raising thread, so slow
     ''' handlers slow the whole run.
     ''' </summary>
-    Public Delegate Sub RecordProcessEventHandler(ByVal strAcNo As String)
     Public Event RecordProcess As RecordProcessEventHandler
     Private dblIPRate As Double
     Private dblAPRate As Double

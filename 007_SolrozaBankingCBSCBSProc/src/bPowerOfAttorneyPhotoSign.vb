@@ -209,7 +209,7 @@ Public Class bPowerOfAttorneyPhotoSign
             AuthoDate = pAuthoDate
             If Me.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update) Then
 
-                UpdateChangeHistory(Branchcode, "PowerOfAttorneyPhotoSign", PowerOfAttorneyAuto, pSpr, EnumSprAction.Pass, pAuthoNode, PowerOfAttorneyAuto, 0, Nothing)
+                UpdateChangeHistory(Branchcode, "PowerOfAttorneyPhotoSign", PowerOfAttorneyAuto, pSpr, EnumClass.TransactionPassRejectEnum.Pass, pAuthoNode, PowerOfAttorneyAuto, 0, Nothing)
                 Return True
             Else
                 Return False
@@ -243,7 +243,7 @@ Public Class bPowerOfAttorneyPhotoSign
             If Me.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update) Then
 
 
-                UpdateChangeHistory(Branchcode, "PowerOfAttorneyPhotoSign", PowerOfAttorneyAuto, pSpr, EnumSprAction.Reject, pAuthoNode, PowerOfAttorneyAuto, 0, Nothing)
+                UpdateChangeHistory(Branchcode, "PowerOfAttorneyPhotoSign", PowerOfAttorneyAuto, pSpr, EnumClass.TransactionPassRejectEnum.Reject, pAuthoNode, PowerOfAttorneyAuto, 0, Nothing)
                 Return True
             Else
                 Return False

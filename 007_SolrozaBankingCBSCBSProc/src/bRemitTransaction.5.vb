@@ -122,7 +122,7 @@ Partial Public Class bRemitTransaction
             End If
 
             ' A debit account is required only when charges are not collected in cash.
-            If ChargeDebitBy <> TransferMode.No Then
+            If ChargeDebitBy <> EnumClass.YesNoEnum.No Then
                 If DebitAcno = 0 Then
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1306") & vbCrLf
                     IsValidDD = False
@@ -272,9 +272,9 @@ Partial Public Class bRemitTransaction
                 If mDTrnREmit.GetRecordFromMonthly(pBrCode, pInstDt, lOrgAutoID) Then
                     ' In VB, And binds tighter than Or, so this reads as three separate
                     ' original/mode pairs.
-                    If mDTrnREmit.CrDr = TransactionNatureEnum.Debit And pCancelBy = TransferMode.Yes _
-                    Or mDTrnREmit.CrDr = TransactionNatureEnum.Debit And pCancelBy = TransferMode.No _
-                    Or mDTrnREmit.CrDr = TransactionNatureEnum.Transfer And pCancelBy = TransferMode.Yes Then
+                    If mDTrnREmit.CrDr = TransactionNatureEnum.Debit And pCancelBy = EnumClass.YesNoEnum.Yes _
+                    Or mDTrnREmit.CrDr = TransactionNatureEnum.Debit And pCancelBy = EnumClass.YesNoEnum.No _
+                    Or mDTrnREmit.CrDr = TransactionNatureEnum.Transfer And pCancelBy = EnumClass.YesNoEnum.Yes Then
                         fChkTrsfCancelIsSame = True
                     Else
                         ' The general message and the mode-specific message are joined by "|"
@@ -386,7 +386,7 @@ Partial Public Class bRemitTransaction
             mTrnRemitDetails = New bTrnRemitDetails
             'To Check if Reversal Entry is neded to be given in Case of Cancellation
             If mRemitMas.GetRecord(BranchCode, RemittanceParam.RemitDDPara, DraftCode) Then
-                If IsDBNull(mRemitMas.GenerateCancelEntry) Or mRemitMas.GenerateCancelEntry = TransferMode.No Then
+                If IsDBNull(mRemitMas.GenerateCancelEntry) Or mRemitMas.GenerateCancelEntry = EnumClass.YesNoEnum.No Then
                     FollowRemitPostForReverse = False
                 Else
                     FollowRemitPostForReverse = True
@@ -428,22 +428,22 @@ Partial Public Class bRemitTransaction
                             PostSucc = True
                             AcNo = DraftCode
                             Amt = Amount
-                            If ChargeDebitBy <> TransferMode.Yes Then
+                            If ChargeDebitBy <> EnumClass.YesNoEnum.Yes Then
                                 Amt = Amount
                             End If
                             .TokenID = TokenNo
                             ' CrDr and TrnType codes follow ChargeDebitBy. No gives 4 on this
                             ' leg and 1 on the debit leg, otherwise 6 and 3. TrnType is 1 or 3
                             ' for both legs.
-                            .CrDr = IIf(ChargeDebitBy = TransferMode.No, 4, 6)
+                            .CrDr = IIf(ChargeDebitBy = EnumClass.YesNoEnum.No, 4, 6)
                             If DDBCType = RemittanceParam.RemitBCPOPara Then
-                                If ChargeDebitBy = TransferMode.Yes Then
+                                If ChargeDebitBy = EnumClass.YesNoEnum.Yes Then
                                     .Particulars = DebitAcno & " : " & InstrumentAlpha & InstrumentNumber & " : BC Cancel - BC Amt Cr : Transfer"
                                 Else
                                     .Particulars = InstrumentAlpha & InstrumentNumber & " : BC Cancel - BC Amt Cr : Cash"
                                 End If
                             Else
-                                If ChargeDebitBy = TransferMode.Yes Then
+                                If ChargeDebitBy = EnumClass.YesNoEnum.Yes Then
                                     .Particulars = DebitAcno & " : " & InstrumentAlpha & InstrumentNumber & " : DD Cancel - DD Amt Cr : Transfer"
                                 Else
                                     .Particulars = InstrumentAlpha & InstrumentNumber & " : DD Cancel - DD Amt Cr : Cash"
@@ -462,7 +462,7 @@ Partial Public Class bRemitTransaction
                         ' the credit leg is written.
                         Case 2 'Charge Account -- Debit
                             PostSucc = True
-                            If ChargeDebitBy = TransferMode.Yes Then
+                            If ChargeDebitBy = EnumClass.YesNoEnum.Yes Then
                                 AcNo = DebitAcno
                                 Amt = Amount
                                 If DDBCType = RemittanceParam.RemitBCPOPara Then
@@ -470,7 +470,7 @@ Partial Public Class bRemitTransaction
                                 Else
                                     .Particulars = DraftCode & " : " & InstrumentAlpha & InstrumentNumber & " : DD Cancel - DD Charges Dr"
                                 End If
-                                .CrDr = IIf(ChargeDebitBy = TransferMode.No, 1, 3)
+                                .CrDr = IIf(ChargeDebitBy = EnumClass.YesNoEnum.No, 1, 3)
                                 .VoucherType = VoucherTypesEnum.TransferVoucher
                                 If DDBC = "DD" Then
                                     .VoucherTakenFrom = 1010
@@ -482,7 +482,7 @@ Partial Public Class bRemitTransaction
                             End If
                     End Select
                     If PostSucc Then
-                        .TrnType = IIf(ChargeDebitBy = TransferMode.No, 1, 3)
+                        .TrnType = IIf(ChargeDebitBy = EnumClass.YesNoEnum.No, 1, 3)
                         .AcNo = AcNo
                         .TrnDate = vWorkingDate & " "
                         .Amount = Amt

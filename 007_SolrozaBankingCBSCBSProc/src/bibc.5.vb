@@ -9,26 +9,6 @@ Imports Solroza.Banking.CBS.BusinessLogic
 Partial Public Class bibc
     Inherits BusinessCommon
 
-    Public Property BranchCode() As Integer
-    Public Property ibctype() As Int16
-    Public Property ibcyear() As Int32
-    Public Property ibcnumber() As Int32
-    Public Property Acno() As Double
-    Public Property draweebankcode() As Int32
-    Public Property draweebranchcode() As Int32
-    Public Property Supervisor() As Int32
-    Public Property Operator_Renamed() As Int32
-    Public Property recchqddnumber() As Int32
-    Public Property recchqdddate() As Object
-    Public Property reccommission() As Decimal
-    Public Property recpostage() As Decimal
-    Public Property recamount() As Decimal
-    Public Property nodenumber() As Int32
-    Public Property rebateamount() As Decimal
-    Public Property ClearingType() As Int16
-    Public Property recchequeby() As Int16
-    Public Property Status() As Int16
-    Public Property BaseType() As Int16
 
     ''' <summary>
     ''' Checks the receipt before posting, appending each failure message to ErrorStr with a "|"

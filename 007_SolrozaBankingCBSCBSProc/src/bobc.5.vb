@@ -84,7 +84,7 @@ Partial Public Class bobc
                     ' For example, an OrgDueDate of 10 March with ExtendedDays of 15 gives a new
                     ' due date of 25 March.
                     OrgDueDate = DateAdd(DateInterval.Day, ExtendedDays, OrgDueDate)
-                    IsDueDtAuthorised = EnYesNo.Yes
+                    IsDueDtAuthorised = EnumClass.YesNoEnum.Yes
                     ' A one-time interest bill moves its next interest date to the new due date. A
                     ' bill with no interest period sets its last interest date to it instead.
                     If InterestPrd = OCCOBCIntPrd.OB_OneTime Then
@@ -105,7 +105,7 @@ Partial Public Class bobc
                     retval = myDO.InsertUpdateRecord(rsMain)
                     ' These resets come after FillRs and the save, so they only change the object
                     ' in memory, not the record just written.
-                    IsDueDtAuthorised = EnYesNo.No
+                    IsDueDtAuthorised = EnumClass.YesNoEnum.No
                     DueDtSupervisor = 0
                     DueDtAuthoNode = 0
                 End If
