@@ -1106,7 +1106,7 @@ Public Class bIBUserMaster
                 If (IsDBNull(.Rows(0).Item("Pin")) OrElse Trim(.Rows(0).Item("Pin")) = "") Then
                     Pin = ""
                 Else
-                    Pin = IIf(IsDBNull(.Rows(0).Item("Pin")), "", objoldFunctions.Decrypt3Des(.Rows(0).Item("Pin"), oldFunctions.eSoftware.General))
+                    Pin = IIf(IsDBNull(.Rows(0).Item("Pin")), "", objoldFunctions.Decrypt3Des(.Rows(0).Item("Pin"), Solroza.General.clsFunctions.eSoftware.General))
                 End If
                 IsTPinChange = IIf(IsDBNull(.Rows(0).Item("IsTPinChange")), "", .Rows(0).Item("IsTPinChange"))
                 IsTPinGenerated = IIf(IsDBNull(.Rows(0).Item("IsTPinGenerated")), 0, .Rows(0).Item("IsTPinGenerated"))
@@ -1119,7 +1119,7 @@ Public Class bIBUserMaster
                 If (IsDBNull(.Rows(0).Item("TPin")) OrElse Trim(.Rows(0).Item("TPin")) = "") Then
                     TPin = ""
                 Else
-                    TPin = IIf(IsDBNull(.Rows(0).Item("TPin")), "", objoldFunctions.Decrypt3Des(.Rows(0).Item("TPin"), oldFunctions.eSoftware.General))
+                    TPin = IIf(IsDBNull(.Rows(0).Item("TPin")), "", objoldFunctions.Decrypt3Des(.Rows(0).Item("TPin"), Solroza.General.clsFunctions.eSoftware.General))
                 End If
 
                 If (IsDBNull(.Rows(0).Item("OldTPin")) OrElse Trim(.Rows(0).Item("OldTPin")) = "") Then
@@ -1138,7 +1138,7 @@ Public Class bIBUserMaster
                 If (IsDBNull(.Rows(0).Item("TPin2")) OrElse Trim(.Rows(0).Item("TPin2")) = "") Then
                     TPin2 = ""
                 Else
-                    TPin2 = objoldFunctions.Decrypt3Des(.Rows(0).Item("TPin2"), oldFunctions.eSoftware.General)
+                    TPin2 = objoldFunctions.Decrypt3Des(.Rows(0).Item("TPin2"), Solroza.General.clsFunctions.eSoftware.General)
                 End If
                 If (IsDBNull(.Rows(0).Item("OldTPin2")) OrElse Trim(.Rows(0).Item("OldTPin2")) = "") Then
                     OldTPin2 = ""
@@ -1155,7 +1155,7 @@ Public Class bIBUserMaster
                 If (IsDBNull(.Rows(0).Item("MobPin")) OrElse Trim(.Rows(0).Item("MobPin")) = "") Then
                     MobPin = ""
                 Else
-                    MobPin = IIf(IsDBNull(.Rows(0).Item("MobPin")), "", objoldFunctions.Decrypt3Des(.Rows(0).Item("MobPin"), oldFunctions.eSoftware.General))
+                    MobPin = IIf(IsDBNull(.Rows(0).Item("MobPin")), "", objoldFunctions.Decrypt3Des(.Rows(0).Item("MobPin"), Solroza.General.clsFunctions.eSoftware.General))
                 End If
 
                 If (IsDBNull(.Rows(0).Item("MobOldPin")) OrElse Trim(.Rows(0).Item("MobOldPin")) = "") Then
@@ -1173,7 +1173,7 @@ Public Class bIBUserMaster
                 If (IsDBNull(.Rows(0).Item("MobTPin")) OrElse Trim(.Rows(0).Item("MobTPin")) = "") Then
                     MobTPin = ""
                 Else
-                    MobTPin = IIf(IsDBNull(.Rows(0).Item("MobTPin")), "", objoldFunctions.Decrypt3Des(.Rows(0).Item("MobTPin"), oldFunctions.eSoftware.General))
+                    MobTPin = IIf(IsDBNull(.Rows(0).Item("MobTPin")), "", objoldFunctions.Decrypt3Des(.Rows(0).Item("MobTPin"), Solroza.General.clsFunctions.eSoftware.General))
                 End If
                 If (IsDBNull(.Rows(0).Item("MobOldTPin")) OrElse Trim(.Rows(0).Item("MobOldTPin")) = "") Then
                     MobOldTPin = ""
@@ -1190,7 +1190,7 @@ Public Class bIBUserMaster
                 If (IsDBNull(.Rows(0).Item("MobTPin2")) OrElse Trim(.Rows(0).Item("MobTPin2")) = "") Then
                     MobTPin2 = ""
                 Else
-                    MobTPin2 = IIf(IsDBNull(.Rows(0).Item("MobTPin2")), "", objoldFunctions.Decrypt3Des(.Rows(0).Item("MobTPin2"), oldFunctions.eSoftware.General))
+                    MobTPin2 = IIf(IsDBNull(.Rows(0).Item("MobTPin2")), "", objoldFunctions.Decrypt3Des(.Rows(0).Item("MobTPin2"), Solroza.General.clsFunctions.eSoftware.General))
                 End If
                 If (IsDBNull(.Rows(0).Item("MobOldTPin2")) OrElse Trim(.Rows(0).Item("MobOldTPin2")) = "") Then
                     MobOldTPin2 = ""
@@ -1264,19 +1264,19 @@ Public Class bIBUserMaster
                 If (IsDBNull(Pin) OrElse Trim(Pin) = "") Then
                     .Rows(0).Item("PIN") = DBNull.Value
                 Else
-                    .Rows(0).Item("Pin") = objoldFunctions.Encrypt3Des(Pin, oldFunctions.eSoftware.General)
+                    .Rows(0).Item("Pin") = objoldFunctions.Encrypt3Des(Pin, Solroza.General.clsFunctions.eSoftware.General)
                 End If
                 .Rows(0).Item("OldUserId") = IIf(OldUserId = "", DBNull.Value, OldUserId)
                 If (IsDBNull(Pin) Or Trim(Pin) = "") Then
                     .Rows(0).Item("PIN") = DBNull.Value
                 Else
-                    .Rows(0).Item("Pin") = objoldFunctions.Encrypt3Des(Pin, oldFunctions.eSoftware.General)
+                    .Rows(0).Item("Pin") = objoldFunctions.Encrypt3Des(Pin, Solroza.General.clsFunctions.eSoftware.General)
                 End If
 
                 If (IsDBNull(OldPin) Or Trim(OldPin) = "") Then
                     .Rows(0).Item("OldPIN") = DBNull.Value
                 Else
-                    .Rows(0).Item("OldPin") = objoldFunctions.Encrypt3Des(OldPin, oldFunctions.eSoftware.General)
+                    .Rows(0).Item("OldPin") = objoldFunctions.Encrypt3Des(OldPin, Solroza.General.clsFunctions.eSoftware.General)
                 End If
                 .Rows(0).Item("IsTPinChange") = IIf(IsTPinChange = "", DBNull.Value, IsTPinChange)
                 .Rows(0).Item("IsTPinGenerated") = IIf(IsTPinGenerated = 0, DBNull.Value, IsTPinGenerated)
@@ -1289,12 +1289,12 @@ Public Class bIBUserMaster
                 If (IsDBNull(TPin) Or Trim(TPin) = "") Then
                     .Rows(0).Item("TPIN") = DBNull.Value
                 Else
-                    .Rows(0).Item("TPin") = objoldFunctions.Encrypt3Des(TPin, oldFunctions.eSoftware.General)
+                    .Rows(0).Item("TPin") = objoldFunctions.Encrypt3Des(TPin, Solroza.General.clsFunctions.eSoftware.General)
                 End If
                 If (IsDBNull(OldTPin) Or Trim(OldTPin) = "") Then
                     .Rows(0).Item("OldTPIN") = DBNull.Value
                 Else
-                    .Rows(0).Item("OldTPin") = objoldFunctions.Encrypt3Des(OldTPin, oldFunctions.eSoftware.General)
+                    .Rows(0).Item("OldTPin") = objoldFunctions.Encrypt3Des(OldTPin, Solroza.General.clsFunctions.eSoftware.General)
                 End If
 
                 .Rows(0).Item("IsTPin2Change") = IIf(IsTPin2Change = "", DBNull.Value, IsTPin2Change)
@@ -1308,12 +1308,12 @@ Public Class bIBUserMaster
                 If (IsDBNull(TPin2) Or Trim(TPin2) = "") Then
                     .Rows(0).Item("TPIN2") = DBNull.Value
                 Else
-                    .Rows(0).Item("TPin2") = objoldFunctions.Encrypt3Des(TPin2, oldFunctions.eSoftware.General)
+                    .Rows(0).Item("TPin2") = objoldFunctions.Encrypt3Des(TPin2, Solroza.General.clsFunctions.eSoftware.General)
                 End If
                 If (IsDBNull(OldTPin2) Or Trim(OldTPin2) = "") Then
                     .Rows(0).Item("OldTPIN2") = DBNull.Value
                 Else
-                    .Rows(0).Item("OldTPin2") = objoldFunctions.Encrypt3Des(OldTPin2, oldFunctions.eSoftware.General)
+                    .Rows(0).Item("OldTPin2") = objoldFunctions.Encrypt3Des(OldTPin2, Solroza.General.clsFunctions.eSoftware.General)
                 End If
 
                 .Rows(0).Item("IsMobPinChange") = IIf(IsMobPinChange = 0, DBNull.Value, IsMobPinChange)
@@ -1327,13 +1327,13 @@ Public Class bIBUserMaster
                 If (IsDBNull(MobPin) Or Trim(MobPin) = "") Then
                     .Rows(0).Item("MobPin") = DBNull.Value
                 Else
-                    .Rows(0).Item("MobPin") = objoldFunctions.Encrypt3Des(MobPin, oldFunctions.eSoftware.General)
+                    .Rows(0).Item("MobPin") = objoldFunctions.Encrypt3Des(MobPin, Solroza.General.clsFunctions.eSoftware.General)
                 End If
 
                 If (IsDBNull(MobOldPin) Or Trim(MobOldPin) = "") Then
                     .Rows(0).Item("MobOldPin") = DBNull.Value
                 Else
-                    .Rows(0).Item("MobOldPin") = objoldFunctions.Encrypt3Des(MobOldPin, oldFunctions.eSoftware.General)
+                    .Rows(0).Item("MobOldPin") = objoldFunctions.Encrypt3Des(MobOldPin, Solroza.General.clsFunctions.eSoftware.General)
                 End If
 
                 .Rows(0).Item("IsMobTPinChange") = IIf(IsMobTPinChange = 0, DBNull.Value, IsMobTPinChange)
@@ -1347,13 +1347,13 @@ Public Class bIBUserMaster
                 If (IsDBNull(MobTPin) Or Trim(MobTPin) = "") Then
                     .Rows(0).Item("MobTPin") = DBNull.Value
                 Else
-                    .Rows(0).Item("MobTPin") = objoldFunctions.Encrypt3Des(MobTPin, oldFunctions.eSoftware.General)
+                    .Rows(0).Item("MobTPin") = objoldFunctions.Encrypt3Des(MobTPin, Solroza.General.clsFunctions.eSoftware.General)
                 End If
 
                 If (IsDBNull(MobOldTPin) Or Trim(MobOldTPin) = "") Then
                     .Rows(0).Item("MobOldTPin") = DBNull.Value
                 Else
-                    .Rows(0).Item("MobOldTPin") = objoldFunctions.Encrypt3Des(MobOldTPin, oldFunctions.eSoftware.General)
+                    .Rows(0).Item("MobOldTPin") = objoldFunctions.Encrypt3Des(MobOldTPin, Solroza.General.clsFunctions.eSoftware.General)
                 End If
 
                 .Rows(0).Item("IsMobTPin2Change") = IIf(IsMobTPin2Change = 0, DBNull.Value, IsMobTPin2Change)
@@ -1367,13 +1367,13 @@ Public Class bIBUserMaster
                 If (IsDBNull(MobTPin2) Or Trim(MobTPin2) = "") Then
                     .Rows(0).Item("MobTPin2") = DBNull.Value
                 Else
-                    .Rows(0).Item("MobTPin2") = objoldFunctions.Encrypt3Des(MobTPin2, oldFunctions.eSoftware.General)
+                    .Rows(0).Item("MobTPin2") = objoldFunctions.Encrypt3Des(MobTPin2, Solroza.General.clsFunctions.eSoftware.General)
                 End If
 
                 If (IsDBNull(MobOldTPin2) Or Trim(MobOldTPin2) = "") Then
                     .Rows(0).Item("MobOldTPin2") = DBNull.Value
                 Else
-                    .Rows(0).Item("MobOldTPin2") = objoldFunctions.Encrypt3Des(MobOldTPin2, oldFunctions.eSoftware.General)
+                    .Rows(0).Item("MobOldTPin2") = objoldFunctions.Encrypt3Des(MobOldTPin2, Solroza.General.clsFunctions.eSoftware.General)
                 End If
 
                 .Rows(0).Item("CellProviderId") = CellProviderId
@@ -1452,25 +1452,25 @@ Public Class bIBUserMaster
             End If
 
             If (UpdateMode = EnumClass.DataUpdateEnum.Update And (Pin <> "" Or TPin <> "")) Then
-                Dim objoldFunctions As New oldFunctions
+                Dim objoldFunctions As New Solroza.General.clsFunctions
 
                 strOldPin = IIf(IsDBNull(rsMain.Rows(0).Item("Pin")), "", rsMain.Rows(0).Item("Pin"))
-                strNewPin = objoldFunctions.Encrypt3Des(Pin, oldFunctions.eSoftware.General)
+                strNewPin = objoldFunctions.Encrypt3Des(Pin, Solroza.General.clsFunctions.eSoftware.General)
 
                 strOldTrnPin = IIf(IsDBNull(rsMain.Rows(0).Item("TPin")), "", rsMain.Rows(0).Item("TPin"))
-                strNewTrnPin = objoldFunctions.Encrypt3Des(TPin, oldFunctions.eSoftware.General)
+                strNewTrnPin = objoldFunctions.Encrypt3Des(TPin, Solroza.General.clsFunctions.eSoftware.General)
 
                 strOldTrnPin2 = IIf(IsDBNull(rsMain.Rows(0).Item("TPin2")), "", rsMain.Rows(0).Item("TPin2"))
-                strNewTrnPin2 = objoldFunctions.Encrypt3Des(TPin2, oldFunctions.eSoftware.General)
+                strNewTrnPin2 = objoldFunctions.Encrypt3Des(TPin2, Solroza.General.clsFunctions.eSoftware.General)
 
                 strOldMobPin = IIf(IsDBNull(rsMain.Rows(0).Item("MobPin")), "", rsMain.Rows(0).Item("MobPin"))
-                strNewMobPin = objoldFunctions.Encrypt3Des(MobPin, oldFunctions.eSoftware.General)
+                strNewMobPin = objoldFunctions.Encrypt3Des(MobPin, Solroza.General.clsFunctions.eSoftware.General)
 
                 strOldMobTrnPin1 = IIf(IsDBNull(rsMain.Rows(0).Item("MobTPin")), "", rsMain.Rows(0).Item("MobTPin"))
-                strNewMobTrnPin1 = objoldFunctions.Encrypt3Des(MobTPin, oldFunctions.eSoftware.General)
+                strNewMobTrnPin1 = objoldFunctions.Encrypt3Des(MobTPin, Solroza.General.clsFunctions.eSoftware.General)
 
                 strOldMobTrnPin2 = IIf(IsDBNull(rsMain.Rows(0).Item("MobTPin2")), "", rsMain.Rows(0).Item("MobTPin2"))
-                strNewMobTrnPin2 = objoldFunctions.Encrypt3Des(MobTPin2, oldFunctions.eSoftware.General)
+                strNewMobTrnPin2 = objoldFunctions.Encrypt3Des(MobTPin2, Solroza.General.clsFunctions.eSoftware.General)
                 objoldFunctions = Nothing
 
                 If strOldPin <> strNewPin Then
@@ -1660,16 +1660,16 @@ Public Class bIBUserMaster
 
     Public Function GeneratePin() As String
         Const Procname As String = "GeneratePin"
-        Dim objoldFunctions As oldFunctions
+        Dim objoldFunctions As Solroza.General.clsFunctions
         Try
             Dim lPinNum As Integer
             Dim bytRandom(3) As Byte
-            objoldFunctions = New oldFunctions
+            objoldFunctions = New Solroza.General.clsFunctions
             Using objRng As New System.Security.Cryptography.RNGCryptoServiceProvider
                 objRng.GetBytes(bytRandom)
             End Using
             lPinNum = CInt(BitConverter.ToUInt32(bytRandom, 0) Mod 100000001UI)
-            GeneratePin = Left(objoldFunctions.Encrypt3Des(lPinNum, oldFunctions.eSoftware.General), 8)
+            GeneratePin = Left(objoldFunctions.Encrypt3Des(lPinNum, Solroza.General.clsFunctions.eSoftware.General), 8)
         Catch ex As Exception
             Throw LANVOVEXError(ex, Procname, g_modName)
         Finally

@@ -80,9 +80,9 @@ Partial Public Class bIntApply
                     blnIsActypeAgainstBorrow = False
                 End If
 
-                Application.DoEvents()
-                Application.DoEvents()
-                Application.DoEvents()
+                System.Windows.Forms.Application.DoEvents()
+                System.Windows.Forms.Application.DoEvents()
+                System.Windows.Forms.Application.DoEvents()
 
                 ' A non-zero PrematureAllow is passed to fApplyNormalDr and stops penal debit
                 ' interest for the row.
@@ -125,9 +125,9 @@ Partial Public Class bIntApply
 ' the next row.
 NextRow:
                 objDailyTrans = Nothing
-                Application.DoEvents()
-                Application.DoEvents()
-                Application.DoEvents()
+                System.Windows.Forms.Application.DoEvents()
+                System.Windows.Forms.Application.DoEvents()
+                System.Windows.Forms.Application.DoEvents()
             Next
             ' Callers always get Nothing; failures arrive as the wrapped exception below.
             Return Nothing
@@ -205,9 +205,9 @@ NextRow:
 
                 drAcType = rsAcType.Rows(0)
 
-                Application.DoEvents()
-                Application.DoEvents()
-                Application.DoEvents()
+                System.Windows.Forms.Application.DoEvents()
+                System.Windows.Forms.Application.DoEvents()
+                System.Windows.Forms.Application.DoEvents()
 
                 mVarCurrencyCode = drAc("currencycode")
 
@@ -245,9 +245,9 @@ NextRow:
 
                 objDailyTrans = Nothing
 
-                Application.DoEvents()
-                Application.DoEvents()
-                Application.DoEvents()
+                System.Windows.Forms.Application.DoEvents()
+                System.Windows.Forms.Application.DoEvents()
+                System.Windows.Forms.Application.DoEvents()
 NextRow:
             Next
 

@@ -98,9 +98,9 @@ Partial Public Class bIntApply
 
                 ' DoEvents keeps the form responsive and lets InfoMsg handlers repaint during
                 ' long runs.
-                Application.DoEvents()
-                Application.DoEvents()
-                Application.DoEvents()
+                System.Windows.Forms.Application.DoEvents()
+                System.Windows.Forms.Application.DoEvents()
+                System.Windows.Forms.Application.DoEvents()
                 Dim iPremature As Int16
                 iPremature = Val(drAcType("PrematureAllow") & "")
 
@@ -452,9 +452,9 @@ ContinueLoan:
                 ' The next pair reads TDBatchNumber only from an objDailyTrans set again after
                 ' this point.
                 objDailyTrans = Nothing
-                Application.DoEvents()
-                Application.DoEvents()
-                Application.DoEvents()
+                System.Windows.Forms.Application.DoEvents()
+                System.Windows.Forms.Application.DoEvents()
+                System.Windows.Forms.Application.DoEvents()
             Next
             ' The application date is updated once for the whole account range, after every
             ' pair is done.

@@ -60,7 +60,7 @@ Partial Public Class bIntApply
                 For Each drAcMst In rsAcMst.Rows
                     ' Lets the Windows Forms message loop run between accounts so progress
                     ' messages show. Other UI handlers can also run mid-loop.
-                    Application.DoEvents() : Application.DoEvents() : Application.DoEvents()
+                    System.Windows.Forms.Application.DoEvents() : System.Windows.Forms.Application.DoEvents() : System.Windows.Forms.Application.DoEvents()
 
                     mIsTurnOverCheck = IIf(Val(drAcType("CheckTurnOverForDrIntCalc").ToString) = 1, True, False)
                     ' Cooperative banks with BaseType 4, the turnover check on and npacode up to 4

@@ -179,7 +179,7 @@ Public Class bMBUserMaster
     Private dr As DataRow
 
     Private Sub FillProperties()
-        Dim objFunctions As New General.oldFunctions
+        Dim objFunctions As New General.clsFunctions
         Try
             CustID = IIf(IsDBNull(rsMain.Rows(0)("CustID")), 0, rsMain.Rows(0)("CustID"))
             IsPinGenerated = IIf(IsDBNull(rsMain.Rows(0)("IsPinGenerated")), 0, rsMain.Rows(0)("IsPinGenerated"))
@@ -197,7 +197,7 @@ Public Class bMBUserMaster
             If IsDBNull(rsMain.Rows(0)("Pin")) = True OrElse Trim(rsMain.Rows(0)("Pin")) = "" Then
                 Pin = ""
             Else
-                Pin = IIf(IsDBNull(rsMain.Rows(0)("Pin")), "", objFunctions.Decrypt3Des(rsMain.Rows(0)("Pin"), General.oldFunctions.eSoftware.software_MBankingPin))
+                Pin = IIf(IsDBNull(rsMain.Rows(0)("Pin")), "", objFunctions.Decrypt3Des(rsMain.Rows(0)("Pin"), General.clsFunctions.eSoftware.swMobileBanking))
             End If
             GroupTrfAllow = IIf(IsDBNull(rsMain.Rows(0)("GroupTrfAllow")), 0, rsMain.Rows(0)("GroupTrfAllow"))
             ThirdPartyTrfAllow = IIf(IsDBNull(rsMain.Rows(0)("ThirdPartyTrfAllow")), 0, rsMain.Rows(0)("ThirdPartyTrfAllow"))
@@ -210,7 +210,7 @@ Public Class bMBUserMaster
     End Sub
     Private Sub FillRs()
         Dim IsPinChanged As Boolean
-        Dim objFunctions As New General.oldFunctions
+        Dim objFunctions As New General.clsFunctions
         Try
             dr = rsMain.Rows(0)
             If dr.RowState <> DataRowState.Added AndAlso IsDBNull(dr("Pin")) = False AndAlso dr("Pin") <> Pin Then IsPinChanged = True
@@ -240,7 +240,7 @@ Public Class bMBUserMaster
             If IsDBNull(Pin) OrElse Pin = "" Then
                 dr("Pin") = DBNull.Value
             Else
-                dr("Pin") = objFunctions.Encrypt3Des(Pin, General.oldFunctions.eSoftware.software_MBankingPin)
+                dr("Pin") = objFunctions.Encrypt3Des(Pin, General.clsFunctions.eSoftware.swMobileBanking)
             End If
 
             dr("GroupTrfAllow") = IIf(GroupTrfAllow = 0, DBNull.Value, GroupTrfAllow)
@@ -288,7 +288,7 @@ Public Class bMBUserMaster
         Dim objData As CBSData.dMBUserMaster
         Dim blnResult As Boolean
         Dim mblnIsPinChanged As Boolean
-        Dim objFunctions As General.oldFunctions
+        Dim objFunctions As General.clsFunctions
         Try
             objData = New CBSData.dMBUserMaster
             If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Insert Then
@@ -297,9 +297,9 @@ Public Class bMBUserMaster
                 rsMain.Rows.Add(dr)
             End If
             If UpdateMode = EnumClass.DataUpdateEnum.Update And Not Pin = "" Then
-                objFunctions = New General.oldFunctions
+                objFunctions = New General.clsFunctions
                 strOldPin = IIf(IsDBNull(rsMain.Rows(0)("Pin")), "", rsMain.Rows(0)("Pin"))
-                strNewPin = objFunctions.Encrypt3Des(Pin, General.oldFunctions.eSoftware.software_MBankingPin)
+                strNewPin = objFunctions.Encrypt3Des(Pin, General.clsFunctions.eSoftware.swMobileBanking)
                 objFunctions = Nothing
                 If strOldPin <> strNewPin Then mblnIsPinChanged = True
             End If

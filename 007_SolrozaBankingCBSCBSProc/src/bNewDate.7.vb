@@ -156,7 +156,7 @@ Partial Public Class bNewDate
                     ' DoEvents lets the form repaint and handle input between accounts during a
                     ' long run.
                     For k = 1 To 10
-                        Application.DoEvents()
+                        System.Windows.Forms.Application.DoEvents()
                     Next
 
                     'Raises the Process event to display process status

@@ -348,10 +348,10 @@ Partial Public Class bNpaCal
 TheNext:
                 ' Yields to the message loop so the form can repaint and handle progress between
                 ' accounts.
-                Application.DoEvents()
-                Application.DoEvents()
-                Application.DoEvents()
-                Application.DoEvents()
+                System.Windows.Forms.Application.DoEvents()
+                System.Windows.Forms.Application.DoEvents()
+                System.Windows.Forms.Application.DoEvents()
+                System.Windows.Forms.Application.DoEvents()
                 PrintLine(FreeFileNo, Replace(Space(80), " ", "-"))
                 ' Provision totals are printed and AccountTypeUpdate runs when the branch changes
                 ' or at the last row. This only works if GetAccountDetail returns rows grouped by

@@ -331,7 +331,7 @@ Public Class bRDAgent
                 OrigLoginPSWEncrypted = ""
             Else
                 OrigLoginPSWEncrypted = rsMain.Rows(0).Item("loginpsw")
-                mvarLoginPSW = IIf(IsDBNull(rsMain.Rows(0).Item("loginpsw")), "", New oldFunctions().Decrypt3Des(rsMain.Rows(0).Item("loginpsw"), oldFunctions.eSoftware.iCBS))
+                mvarLoginPSW = IIf(IsDBNull(rsMain.Rows(0).Item("loginpsw")), "", New Solroza.General.clsFunctions().Decrypt3Des(rsMain.Rows(0).Item("loginpsw"), Solroza.General.clsFunctions.eSoftware.swCBS))
             End If
             CommPatternForLien = IIf(IsDBNull(rsTmp.Rows(0).Item("CommPatternForLien")), "", rsTmp.Rows(0).Item("CommPatternForLien"))
             CommSubPatternNoForLien = IIf(IsDBNull(rsTmp.Rows(0).Item("CommSubPatternNoForLien")), "", rsTmp.Rows(0).Item("CommSubPatternNoForLien"))
@@ -345,7 +345,7 @@ Public Class bRDAgent
 
     Private Sub FillRs()
         Dim rsTmp As DataTable
-        Dim objFn As oldFunctions
+        Dim objFn As Solroza.General.clsFunctions
 
         Try
             rsTmp = rsMain
@@ -370,8 +370,8 @@ Public Class bRDAgent
             If mvarLoginPSW & "" = "" Then
                 rsTmp.Rows(0).Item("loginpsw") = IIf(OrigLoginPSWEncrypted = "", DBNull.Value, OrigLoginPSWEncrypted)
             Else
-                objFn = New oldFunctions
-                rsTmp.Rows(0).Item("loginpsw") = objFn.Encrypt3Des(LoginPSW, oldFunctions.eSoftware.iCBS)
+                objFn = New Solroza.General.clsFunctions
+                rsTmp.Rows(0).Item("loginpsw") = objFn.Encrypt3Des(LoginPSW, Solroza.General.clsFunctions.eSoftware.swCBS)
                 objFn = Nothing
             End If
             rsTmp.Rows(0).Item("CommPatternForLien") = IIf(CommPatternForLien = "", DBNull.Value, CommPatternForLien)
