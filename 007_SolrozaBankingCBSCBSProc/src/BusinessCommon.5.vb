@@ -3,7 +3,6 @@ Imports Solroza.Banking.CBS.Enums.EnumClass
 Imports System.Drawing.Printing 'this is used to access the PaperSize class.
 Imports Solroza.Banking.CBS.Enums
 Imports System.Math
-Imports Solroza.Banking.CBS.Enums
 Imports System.Transactions
 
 Partial Public Class BusinessCommon
