@@ -266,7 +266,7 @@ Partial Public Class BusinessCommon
                     .UserEndDate = DateAdd(DateInterval.Day, -1, dtWorkingDate)
                     ' The nature comes from the bank setting, not from the account, so the
                     ' term loan rules below follow the bank rather than the product.
-                    bytProductNature = basConst.GetBankNature()
+                    bytProductNature = getBankNature()
 
                     If IsForAcClose = 1 Then
                         Dim objLAccTP As New dLoanAccountTypePara

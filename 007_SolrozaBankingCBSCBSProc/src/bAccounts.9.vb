@@ -171,7 +171,7 @@ Partial Public Class bAccounts
                     mblnOkay = True
                     Exit Try
                 Else
-                    If basConst.GetBankNature() = 9 Then
+                    If getBankNature() = 9 Then
 
                         If LoanDetails.IntFreq <> 0 Then
                             Dim lonIninst As Integer
@@ -295,7 +295,7 @@ Partial Public Class bAccounts
                             End If
                         End If
 
-                        If basConst.GetBankNature() = 15 Then
+                        If getBankNature() = 15 Then
                             If .GracePeriod > 0 Then
                                 ' Grace interest uses a 360-day year with the rate in percent, at
                                 ' the rate of the last slab reached. For example, 100000 at 12%
@@ -480,7 +480,7 @@ Partial Public Class bAccounts
                 If .Count > 0 Then
                     For i = 1 To .Count
                         curTotDisbAmt = curTotDisbAmt + .Item(i).DisbAmount
-                        If basConst.GetBankNature <> 10 Then
+                        If getBankNature <> 10 Then
                             If CDate(.Item(i).DisbDate) < CDate(OpeningDate) Then
                                 mblnOkay = False
                                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.AccountResource, "Msg0086") & "|"

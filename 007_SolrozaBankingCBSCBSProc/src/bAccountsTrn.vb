@@ -223,7 +223,7 @@ Public Class bAccountsTrn
             ' Any nonzero value counts as True.
             pAllowAccessFromOtherBranch = IIf(Val(dRw.Item("AllowAccessFromOtherBranch").ToString) = 0, False, True)
 
-            AcBaseType = CByte(basConst.GetBankNature())
+            AcBaseType = CByte(getBankNature())
 
             ' A plain-vanilla bank with base type 1, or a non-CBS bank with base type 4 or 5,
             ' starts the statement from the opening date. All other cases use StatementDate. A
@@ -319,7 +319,7 @@ Public Class bAccountsTrn
         Try
             ObjdAccountstrn = New dAccountsTrn
 
-            bankNature = CByte(basConst.GetBankNature())
+            bankNature = CByte(getBankNature())
             ' The data object reads this property during the query, so it must be copied before
             ' GetListForPartyStatement is called.
             ObjdAccountstrn.PartyStmtTrnType = PartyStmtTrnType

@@ -335,10 +335,10 @@ Partial Public Class bCashierTransactions
                                 ' are left unauthorised and deferred for these bank natures, or
                                 ' when acknowledgement is required. All other movements are
                                 ' auto-authorised in the batch.
-                                If (basConst.GetBankNature = bankNatureEnum.std_Bank_XO_ OrElse basConst.GetBankNature = bankNatureEnum.az_Small_Finance_Bank OrElse basConst.GetBankNature = bankNatureEnum.std_Bank_XOX_ OrElse TellerToTellerAckReq()) And (OptionId = 12 Or OptionId = 13) And blnFromTellerToHC Then
+                                If (getBankNature = bankNatureEnum.std_Bank_XO_ OrElse getBankNature = bankNatureEnum.az_Small_Finance_Bank OrElse getBankNature = bankNatureEnum.std_Bank_XOX_ OrElse TellerToTellerAckReq()) And (OptionId = 12 Or OptionId = 13) And blnFromTellerToHC Then
                                     .TrnProcessType = TransProcessEnum.DEFERENCE
                                     .Authorised = 0
-                                ElseIf (basConst.GetBankNature = bankNatureEnum.az_Payment_Bank AndAlso (OptionId = 12 Or OptionId = 13) And blnFromTellerToHC) Then
+                                ElseIf (getBankNature = bankNatureEnum.az_Payment_Bank AndAlso (OptionId = 12 Or OptionId = 13) And blnFromTellerToHC) Then
                                     .TrnProcessType = TransProcessEnum.DEFERENCE
                                     .Authorised = 0
                                     '' to be thought over but this handling item blnFromTellerToHC comes from only two places when we are paying cash to cashier , in that case this value is made TRUE 

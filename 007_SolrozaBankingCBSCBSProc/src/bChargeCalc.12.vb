@@ -161,7 +161,7 @@ Partial Public Class bChargeCalc
                         Else
                             ' For bank nature 11 with an amount given, the percentage is taken
                             ' on amount times units. For example, 10000 x 1 x 0.5 / 100 = 50.
-                            If basConst.GetBankNature() = 11 And decAmount > 0 Then
+                            If getBankNature() = 11 And decAmount > 0 Then
                                 GetRunTimeChgForPatternSubPattern = ((decAmount * lintUnConsumedUnits) * lsrGetAcNoBrGradeAcTypeChg("Percentage")) / 100
                             Else
                                 ' Otherwise the unit count itself is treated as the amount.
@@ -194,7 +194,7 @@ ExitRun:
             End If
             ' Bank nature 20 uses its own service tax routine. Both receive the charge before
             ' tax.
-            If basConst.GetBankNature() = 20 Then
+            If getBankNature() = 20 Then
                 lServiceTaxAmount = GetServiceTaxApplicableAUCB(pChargesNo, pRetPLAcno, pPatternNo, pSubPatternNo, ldtEnqTransfer, GetRunTimeChgForPatternSubPattern, 0, pOutServiceTaxInfo, pOutServiceTaxVouchInfo, pServiceTaxApplicable, RoundOffVal, pDefChg_CommAmt)
             Else
                 lServiceTaxAmount = GetServiceTaxApplicable(pChargesNo, pRetPLAcno, pPatternNo, pSubPatternNo, ldtEnqTransfer, GetRunTimeChgForPatternSubPattern, 0, pOutServiceTaxInfo, pOutServiceTaxVouchInfo, pServiceTaxApplicable, RoundOffVal, pDefChg_CommAmt)

@@ -257,7 +257,7 @@ Partial Public Class bChargeCalc
                                     ' For bank nature 11, the average balance covers the whole
                                     ' span from the last application to EndDate, not just this
                                     ' sub-period.
-                                    If (basConst.GetBankNature() = 11) Then
+                                    If (getBankNature() = 11) Then
                                         mBalanceForChgCal = GetAvgBalForAcBRISAREL(pAcNo, dteLastApplDate, dteDateMax)
 
                                     Else
@@ -265,7 +265,7 @@ Partial Public Class bChargeCalc
                                         mBalanceForChgCal = GetAvgBalanceARS(pAcNo, dteFrom, varToDate)
                                     End If
                                 Else
-                                    If (basConst.GetBankNature() = 11) Then
+                                    If (getBankNature() = 11) Then
                                         mBalanceForChgCal = GetAvgBalForAcBRISAREL(pAcNo, dteLastApplDate, dteDateMax)
                                     Else
                                         mBalanceForChgCal = GetAvgBalance(pAcNo, dteFrom, varToDate)
@@ -288,7 +288,7 @@ Partial Public Class bChargeCalc
                                 ' passes mClearBalance; other banks pass mInoprPeriod.
                                 If StartChargeNo = 154 Then
 
-                                    If basConst.GetBankNature() = 15 Then
+                                    If getBankNature() = 15 Then
                                         mChgForAcNo = FChGForInoperativeAC(pAcNo, mClearBalance, rsPatSubPat, dteFrom, varToDate)
                                         Exit Function
                                     Else
@@ -468,7 +468,7 @@ Partial Public Class bChargeCalc
 
                         ElseIf rsPatType.Rows(0)("ApplyAmtType") = 2 Then
                             If mMinBalWithAvgBal = True Then
-                                If (basConst.GetBankNature() = 11) Then
+                                If (getBankNature() = 11) Then
                                     mBalanceForChgCal = GetAvgBalForAcBRISAREL(pAcNo, dteLastApplDate, dteDateMax)
 
                                 Else
@@ -476,7 +476,7 @@ Partial Public Class bChargeCalc
                                     mBalanceForChgCal = GetAvgBalanceARS(pAcNo, dteFrom, varToDate)
                                 End If
                             Else
-                                If (basConst.GetBankNature() = 11) Then
+                                If (getBankNature() = 11) Then
                                     mBalanceForChgCal = GetAvgBalForAcBRISAREL(pAcNo, dteLastApplDate, dteDateMax)
                                 Else
                                     mBalanceForChgCal = GetAvgBalance(pAcNo, dteFrom, varToDate)

@@ -87,7 +87,7 @@ Partial Public Class bChargeCalcARS
                                 If mExemption > 0 Then mSTaxAmt = mSTaxAmt - (mSTaxAmt * mExemption / 100)
                                 ' For locker transactions at bank nature 10, a positive pSTaxAmt
                                 ' replaces the computed tax after exemption and before rounding.
-                                If lockerTrn = 1 AndAlso basConst.GetBankNature() = 10 Then
+                                If lockerTrn = 1 AndAlso getBankNature() = 10 Then
                                     If pSTaxAmt > 0 Then mSTaxAmt = pSTaxAmt
                                 End If
                                 Dim BS As New bsTaxMaster
@@ -102,7 +102,7 @@ Partial Public Class bChargeCalcARS
 
                                 End If
                                 BS = Nothing
-                                If Not (lockerTrn = 1 AndAlso (basConst.GetBankNature() = 10 OrElse basConst.GetBankNature() = 11)) Then
+                                If Not (lockerTrn = 1 AndAlso (getBankNature() = 10 OrElse getBankNature() = 11)) Then
                                     pInOutComm_Chg = pInOutComm_Chg - mSTaxAmt
                                 End If
                                 If mRound > 0 Then
@@ -139,7 +139,7 @@ Partial Public Class bChargeCalcARS
                                             ' 12 = 20.
                                             mTax = Math.Round((mSTaxAmt * mTaxPercent / mPercentage), 2)
 
-                                            If Not (lockerTrn = 1 AndAlso basConst.GetBankNature() = 11) Then
+                                            If Not (lockerTrn = 1 AndAlso getBankNature() = 11) Then
                                                 pInOutComm_Chg = pInOutComm_Chg - mTax
                                             End If
                                             If pInOutComm_Chg < 0 Then

@@ -777,7 +777,7 @@ UpdateBranchLastChqNo:
                     objChqBkSumm.UpdateSummarisedPosition(lngBranchId, shtPages, lngNoBooks)
                 End If
             End With
-            shtNature = basConst.GetBankNature
+            shtNature = getBankNature
             ''Check the balance to provision for the charges.
             If intPassReject = TransactionPassRejectEnum.enuPass _
                 AndAlso decChargeAmt > 0 _
@@ -1109,7 +1109,7 @@ UpdateBranchLastChqNo:
         Dim runTimeInformation As String = String.Empty
         blnRetVal = True
         Try
-            shtNature = basConst.GetBankNature
+            shtNature = getBankNature
             'call identifies that chq book is being issue to customer account
             'this will consider cheque book issue charges if any balance is available
             If ChequeBookIssueCharges > 0 AndAlso shtNature = BankNatureEnum.enUnionBankNepal Then 'NEPAL = 12

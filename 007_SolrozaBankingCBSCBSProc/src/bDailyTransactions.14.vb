@@ -295,7 +295,7 @@ Partial Public Class bDailyTransactions
                                 End If
                                 ' Regional rural banks also cap bank-charges drafts at the
                                 ' cash-issue maximum.
-                                If basConst.GetBankNature = BankNatureEnum.RegionalRuralBank Then
+                                If getBankNature = BankNatureEnum.RegionalRuralBank Then
                                     If mvarAmount > RemitBackData.MaxAmountCashIssue Then
                                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0214") & "|"
                                         Return False

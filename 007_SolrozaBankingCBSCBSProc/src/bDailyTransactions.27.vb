@@ -161,7 +161,7 @@ Partial Public Class bDailyTransactions
                             End If
 
                             'Advance Installment Amount Recovery
-                            If basConst.GetBankNature() = EnumClass.BankNatureEnum.AndhraPragathiGraminaBank And Accounts.AccountType.IntOnEMIBasis = EnumClass.IntOnEMIBasisEnum.EMISlabBased And Accounts.LoanDetails.InstallmentType = EnumClass.LoanInstallmentTypeEnum.EMI Then
+                            If getBankNature() = EnumClass.BankNatureEnum.AndhraPragathiGraminaBank And Accounts.AccountType.IntOnEMIBasis = EnumClass.IntOnEMIBasisEnum.EMISlabBased And Accounts.LoanDetails.InstallmentType = EnumClass.LoanInstallmentTypeEnum.EMI Then
                                 ' Advance instalment recovery is kept in OverDue2 before the loan
                                 ' record is saved.
                                 Accounts.LoanDetails.OverDue2 = Accounts.LoanDetails.GetAdvanceInstRecAmtFromSchForEMI(Accounts.AcNo, TrnDate)

@@ -1503,7 +1503,7 @@ SkipInterestToPL:
                 ' NBFC with only a credit provision posts it to the interest payable account with
                 ' a narration on the deposit. Every other case posts both provision directions to
                 ' the overdue interest GL.
-                If basConst.GetBankNature = EnumClass.BankNatureEnum.NBFC And Not mvarInterestProvisionCreditToPayable = 0 And mvarInterestProvisionDebitToPayable = 0 Then
+                If getBankNature = EnumClass.BankNatureEnum.NBFC And Not mvarInterestProvisionCreditToPayable = 0 And mvarInterestProvisionDebitToPayable = 0 Then
                     If myAccount.GetRecord(mInterestPayableAcno, Nothing, 0, 0, True, True) Then
                         mvarAcNo = mInterestPayableAcno
                         mvarDepositNumber = 0

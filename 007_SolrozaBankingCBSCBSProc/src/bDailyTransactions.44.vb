@@ -337,7 +337,7 @@ Partial Public Class bDailyTransactions
             ' This reads the bank nature through basConst, not _BankNature. For this nature,
             ' PrdInMonth = 0 skips the reversal, and RevFromAgent = 1 debits the agent's own
             ' account instead of this transaction's account.
-            If basConst.GetBankNature() = BankNatureEnum.CoopBankNewYML Then
+            If getBankNature() = BankNatureEnum.CoopBankNewYML Then
                 If objDailyDeposBookingRules.PrdInMonth = 0 Then
                     Return True
                 End If

@@ -154,7 +154,7 @@ Partial Public Class bDailyTransactions
 
                 ' Cash debits in bank nature 11 use the account's total limit as of the
                 ' transaction date instead of the stored drawing power.
-                If CrDr = TransactionNatureEnum.Cash AndAlso basConst.GetBankNature() = 11 Then
+                If CrDr = TransactionNatureEnum.Cash AndAlso getBankNature() = 11 Then
                     sStockDrwPower = New dLimitAccount().getAcTotalLimit(mvarAcNo, mvarTrnDate, False)
 
                 Else

@@ -467,7 +467,7 @@ Partial Public Class bDailyTransactions : Inherits BusinessCommon : Implements I
         CPCSTrn = New bTrnCPCS
         ' The bank nature is read once per instance. A later change to the value returned by
         ' GetBankNature is not seen by an existing object.
-        _BankNature = basConst.GetBankNature()
+        _BankNature = getBankNature()
     End Sub
     ''' <summary>
     ''' This overload only reads the bank nature. No sub-objects are created, whatever
@@ -475,7 +475,7 @@ Partial Public Class bDailyTransactions : Inherits BusinessCommon : Implements I
     ''' Code reached through this overload must check for Nothing before use.
     ''' </summary>
     Public Sub New(ByVal LoadSubObjects As Boolean)
-        _BankNature = basConst.GetBankNature()
+        _BankNature = getBankNature()
     End Sub
 
     ''' <summary>

@@ -95,7 +95,7 @@ Partial Public Class bDepositMaster
                     ' A caller rate is used when it is nonzero or pUserInputRate is set, so
                     ' pUserInputRate with rate 0 computes at 0.
                     If pNewRatebyUser = 0 And pUserInputRate = False Then
-                        If mBankingMethod > 0 And basConst.GetBankNature() = 19 Then
+                        If mBankingMethod > 0 And getBankNature() = 19 Then
                             Dim pIntFoqDate As Date
                             pIntFoqDate = GetLastQuarterDate(WorkingDate)
                             ' Uses the deposit's own period rather than the overdue period, with

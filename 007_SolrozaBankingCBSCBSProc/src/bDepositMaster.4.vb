@@ -126,12 +126,12 @@ Partial Public Class bDepositMaster
                                 End If
                             End If
                             'Get the Premature Interest Amount
-                            If basConst.GetBankNature() = 10 And objAccountType.IsOpenEndedFD = 1 And Me.InterestIndicator = 2 Then
+                            If getBankNature() = 10 And objAccountType.IsOpenEndedFD = 1 And Me.InterestIndicator = 2 Then
                                 ' With these bank and scheme settings the stored interest amount
                                 ' is used as is. No premature recalculation is done and the
                                 ' maximum-instalment rule below does not apply.
                                 NewInterest = Me.InterestAmount
-                            ElseIf basConst.GetBankNature() = 19 AndAlso objAccountType.BankingMethod > 0 Then
+                            ElseIf getBankNature() = 19 AndAlso objAccountType.BankingMethod > 0 Then
                                 NewInterest = Me.InterestAmount
                             Else
                                 If mvarSchemeNature = "R" And objAccountType.CheckTurnOverForDrIntCalc = 1 Then
@@ -163,7 +163,7 @@ Partial Public Class bDepositMaster
                                 If Not Me.IsOverdue Then                'Case IIaA 'Overdue Account Does not get Provisions
                                     If Not IsDBNull(mvarProvisionDate) Then         'Case IIaA(i) 'Account is Fully Provisioned
                                         If mvarProvisionDate < mvarMaturityDate Then
-                                            If basConst.GetBankNature() = 19 AndAlso gBankingMethod(Me.Acno) > 0 Then
+                                            If getBankNature() = 19 AndAlso gBankingMethod(Me.Acno) > 0 Then
                                                 ' Same as the line below, but the interest amount is
                                                 ' added back for bank nature 19 with a banking
                                                 ' method.

@@ -125,7 +125,7 @@ Partial Public Class bFDInteresEVBEFEN
                     End If
                     ' This overwrites the previous value rather than adding to it, on both
                     ' provision paths.
-                    If basConst.GetBankNature = enmBankNature.Nationalised Then
+                    If getBankNature = enmBankNature.Nationalised Then
                         .EnticipatedInterest = pIntAmt
                     End If
 

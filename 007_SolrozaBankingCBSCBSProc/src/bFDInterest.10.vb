@@ -125,7 +125,7 @@ Partial Public Class bFDInterest
             ' For bank nature 11, each month's minimum balance is capped at the installments due
             ' up to pEndDt. InterestAmount is added when InterestIndicator = 1. The count is taken
             ' once, against pEndDt, not per month.
-            If basConst.GetBankNature() = 11 Then
+            If getBankNature() = 11 Then
                 If objDeposit.InstallmentFrequency = 1 Then
                     lFDSch = DateDiff(DateInterval.Month, objDeposit.DepositDate, pEndDt, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
                 ElseIf objDeposit.InstallmentFrequency = 3 Then
@@ -173,7 +173,7 @@ Partial Public Class bFDInterest
                     ldecMinBal = GetMinBalBetweenDate(lStartDt, lEndDt, lCurdate, objDeposit.Acno, False, False)
                 End If
 
-                If basConst.GetBankNature() = 11 Then
+                If getBankNature() = 11 Then
                     If ldecDepMonInst <> 0 Then
                         If ldecDepMonInst < ldecMinBal Then
                             ldecMinBal = ldecDepMonInst

@@ -81,9 +81,9 @@ Partial Public Class bFDInterest
             ' 19 with banking method 1, or for a flexi scheme with part withdrawals. Every other
             ' matured deposit takes the balance formula below.
             If CDate(mdat) >= objDeposit.MaturityDate Then
-                If ((vblnIsCalledFromDayBegin AndAlso basConst.GetBankNature() = 19 AndAlso mBankingmethod = 1) OrElse _
+                If ((vblnIsCalledFromDayBegin AndAlso getBankNature() = 19 AndAlso mBankingmethod = 1) OrElse _
                     (objAcType.AllowFlexi = 1 AndAlso CDec(objDeposit.PartWithdrawal) > 0)) Then
-                    If vblnIsCalledFromDayBegin AndAlso basConst.GetBankNature() = 19 AndAlso mBankingmethod = 1 Then
+                    If vblnIsCalledFromDayBegin AndAlso getBankNature() = 19 AndAlso mBankingmethod = 1 Then
                         ' This call and the next differ only in the flag after the instalment
                         ' argument. The instalment amount is passed only for schemes of nature
                         ' "R".
@@ -268,7 +268,7 @@ Partial Public Class bFDInterest
             Else
                 ' At day-begin for bank nature 19 with a banking method set, pRetFromDate is left
                 ' as the caller passed it.
-                If Not (vblnIsCalledFromDayBegin AndAlso Val(CStr(CType(objAcType.BankingMethod, Integer)) & "") > 0 AndAlso basConst.GetBankNature() = 19) Then
+                If Not (vblnIsCalledFromDayBegin AndAlso Val(CStr(CType(objAcType.BankingMethod, Integer)) & "") > 0 AndAlso getBankNature() = 19) Then
                     pRetFromDate = CDate(objDeposit.ProvisionDate).AddDays(1)
                 End If
             End If
@@ -327,7 +327,7 @@ Partial Public Class bFDInterest
             With mvarIntPayDtls
                 ' For bank nature 11 the lien-account lookup is tried first. The plain lookup is
                 ' used only when collection is not allowed on it.
-                If basConst.GetBankNature() = 11 Then
+                If getBankNature() = 11 Then
                     fGetMultipleIntAplAc = .FetchIntMatPayAcNoPctForLienAc(pAcNo, objDeposit.DepositNumber, lblnIsIntCollcAllowed)
                     If Not lblnIsIntCollcAllowed Then
                         fGetMultipleIntAplAc = .FetchIntMatPayAcNoPct(pAcNo, objDeposit.DepositNumber, True, False)

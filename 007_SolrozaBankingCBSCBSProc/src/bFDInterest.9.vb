@@ -108,7 +108,7 @@ Partial Public Class bFDInterest
                         ' For recurring and fixed schemes under bank nature 19, no provision is
                         ' made until InterestAfterPeriodMonth months have passed since the deposit
                         ' date.
-                        If (objAcType.SchemeNature = "R" Or objAcType.SchemeNature = "F") And objAcType.InterestAfterPeriodMonth > 0 AndAlso basConst.GetBankNature() = 19 Then
+                        If (objAcType.SchemeNature = "R" Or objAcType.SchemeNature = "F") And objAcType.InterestAfterPeriodMonth > 0 AndAlso getBankNature() = 19 Then
                             dateForadd = CDate(objDeposit.DepositDate)
                             If dateForadd.AddMonths(objAcType.InterestAfterPeriodMonth) > IntDate Then
                                 Continue For

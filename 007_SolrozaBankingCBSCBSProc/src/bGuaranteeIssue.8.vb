@@ -393,7 +393,7 @@ ChargesDone:
             End If
 
             'Reverse Margin Money
-            If (basConst.GetBankNature() = BankNatureEnum.InvestorServicesTORRELIA OrElse basConst.GetBankNature() = BankNatureEnum.GALTETRA) And (Math.Round((Me.Amount * Me.MarginPct) / 100, 2) > 0 Or mvarMarginAmt > 0) Then
+            If (getBankNature() = BankNatureEnum.InvestorServicesTORRELIA OrElse getBankNature() = BankNatureEnum.GALTETRA) And (Math.Round((Me.Amount * Me.MarginPct) / 100, 2) > 0 Or mvarMarginAmt > 0) Then
                 With oTxn
                     .TrnProcessType = 5
                     .AcNo = objBgDtls.ReferenceAcNo

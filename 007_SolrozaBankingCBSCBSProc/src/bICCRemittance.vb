@@ -1205,7 +1205,7 @@ Partial Public Class bICCRemittance
                             IsValid = False
                         End If
                     Case vcRecBankersChq, vcRecByAdvice, vcRecSelfDraf
-                        If ((basConst.GetBankNature() = 17) AndAlso ((BillType = 54) OrElse (BillType = 55))) = False Then
+                        If ((getBankNature() = 17) AndAlso ((BillType = 54) OrElse (BillType = 55))) = False Then
                             If (fIsValidBranch(sendbranchcode) = False) Then
                                 ErrorStr &= GetBusinessMessage(BusinessResource.CommonResource, "Msg0923") & "|"
                                 IsValid = False

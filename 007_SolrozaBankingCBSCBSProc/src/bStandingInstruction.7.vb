@@ -102,7 +102,7 @@ Partial Public Class bStandingInstruction
             ClearViewStateForLoan()
 
             'Get report of Loan Account
-            If (mLoanRepayWithBreakup = 1 Or basConst.GetBankNature = 17 Or basConst.GetBankNature = 11 Or basConst.GetBankNature = 15) And bytGenerateRecPayvch = 1 Then
+            If (mLoanRepayWithBreakup = 1 Or getBankNature = 17 Or getBankNature = 11 Or getBankNature = 15) And bytGenerateRecPayvch = 1 Then
                 ShowExtraLoanDtl(pobjAccounts, pAmount, pWorkingDate)                      ' To show the standard repayment format
             Else                                 ' For Core Banking
                 FillLoanInfo(pobjAccounts, pAmount)

@@ -64,7 +64,7 @@ Partial Public Class bStatistics
                     If StatCode = iEnumClass.spStatictics.InsuranceCompanyMst Or StatCode = iEnumClass.spStatictics.cCompanyShareholderAssociation Then
                         If AllowHis Then
                             If rstTemp("Name").ToString.Trim.ToUpper <> CStr("" & Descr).Trim.ToUpper Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Name", rstTemp("Name").ToString, "Old Name: " & rstTemp("Name").ToString, Descr, "New Name: " & Descr, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Name", rstTemp("Name").ToString, "Old Name: " & rstTemp("Name").ToString, Descr, "New Name: " & Descr, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                         End If
                         ' An empty Descr is stored as DBNull.
@@ -72,7 +72,7 @@ Partial Public Class bStatistics
                     ElseIf StatCode = iEnumClass.spStatictics.cChargeType Then
                         If AllowHis Then
                             If rstTemp("Charges").ToString.Trim.ToUpper <> CStr("" & Charges).Trim.ToUpper Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Charges", rstTemp("Charges").ToString, "Old Charges: " & rstTemp("Charges").ToString, Charges, "New Name: " & Charges, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Charges", rstTemp("Charges").ToString, "Old Charges: " & rstTemp("Charges").ToString, Charges, "New Name: " & Charges, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                         End If
                         ' On insert an empty Charges is stored as DBNull.
@@ -80,7 +80,7 @@ Partial Public Class bStatistics
                     ElseIf StatCode = iEnumClass.spStatictics.cIBCompanyTable Or StatCode = iEnumClass.spStatictics.cTFCompanyTable Then
                         If AllowHis Then
                             If rstTemp("companyname").ToString.Trim.ToUpper <> CStr("" & IBCompanyName).Trim.ToUpper Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "companyname", rstTemp("companyname").ToString, "Old companyname: " & rstTemp("companyname").ToString, IBCompanyName, "New companyname: " & IBCompanyName, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "companyname", rstTemp("companyname").ToString, "Old companyname: " & rstTemp("companyname").ToString, IBCompanyName, "New companyname: " & IBCompanyName, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                         End If
                         ' Stored as given, with no DBNull for empty text.
@@ -88,28 +88,28 @@ Partial Public Class bStatistics
                     ElseIf StatCode = iEnumClass.spStatictics.cGuaranteeType Then
                         If AllowHis Then
                             If rstTemp("GuaranteeType").ToString.Trim.ToUpper <> CStr("" & GuaranteeType).Trim.ToUpper Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "GuaranteeType", rstTemp("GuaranteeType").ToString, "Old GuaranteeType: " & rstTemp("GuaranteeType").ToString, GuaranteeType, "New GuaranteeType: " & GuaranteeType, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "GuaranteeType", rstTemp("GuaranteeType").ToString, "Old GuaranteeType: " & rstTemp("GuaranteeType").ToString, GuaranteeType, "New GuaranteeType: " & GuaranteeType, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                         End If
                         rstTemp("GuaranteeType") = GuaranteeType
                     ElseIf StatCode = iEnumClass.spStatictics.cInstitution Then
                         If AllowHis Then
                             If rstTemp("institutionname").ToString.Trim.ToUpper <> CStr("" & IBInstitutionName).Trim.ToUpper Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "institutionname", rstTemp("institutionname").ToString, "Old institutionname: " & rstTemp("institutionname").ToString, IBInstitutionName, "New institutionname: " & IBInstitutionName, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "institutionname", rstTemp("institutionname").ToString, "Old institutionname: " & rstTemp("institutionname").ToString, IBInstitutionName, "New institutionname: " & IBInstitutionName, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                         End If
                         rstTemp("institutionname") = IBInstitutionName
                     ElseIf StatCode = iEnumClass.spStatictics.cPilgrims Then
                         If AllowHis Then
                             If rstTemp("Pilgrimname").ToString.Trim.ToUpper <> CStr("" & IBPilgrimName).Trim.ToUpper Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Pilgrimname", rstTemp("Pilgrimname").ToString, "Old Pilgrimname: " & rstTemp("Pilgrimname").ToString, IBPilgrimName, "New Pilgrimname: " & IBPilgrimName, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Pilgrimname", rstTemp("Pilgrimname").ToString, "Old Pilgrimname: " & rstTemp("Pilgrimname").ToString, IBPilgrimName, "New Pilgrimname: " & IBPilgrimName, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                         End If
                         rstTemp("Pilgrimname") = IBPilgrimName
                     ElseIf StatCode = iEnumClass.spStatictics.cEventsTable Or StatCode = iEnumClass.spStatictics.cNotesEventsTable Then
                         If AllowHis Then
                             If rstTemp("Description").ToString.Trim.ToUpper <> CStr("" & Descr).Trim.ToUpper Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Description", rstTemp("Description").ToString, "Old Description: " & rstTemp("Description").ToString, Descr, "New Description: " & Descr, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Description", rstTemp("Description").ToString, "Old Description: " & rstTemp("Description").ToString, Descr, "New Description: " & Descr, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                         End If
                         ' Stored as given, with no DBNull for empty text.
@@ -117,17 +117,17 @@ Partial Public Class bStatistics
                     ElseIf StatCode = iEnumClass.spStatictics.cVouchers Then
                         If AllowHis Then
                             If Val(rstTemp("RefNoRequired").ToString) <> RefNoRequired Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "RefNoRequired", rstTemp("RefNoRequired").ToString, "Old RefNoRequired: " & rstTemp("RefNoRequired").ToString, RefNoRequired, "New RefNoRequired: " & RefNoRequired, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "RefNoRequired", rstTemp("RefNoRequired").ToString, "Old RefNoRequired: " & rstTemp("RefNoRequired").ToString, RefNoRequired, "New RefNoRequired: " & RefNoRequired, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                         End If
                         If AllowHis Then
                             If Val(rstTemp("RefNoUnique").ToString) <> RefNoUnique Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "RefNoUnique", rstTemp("RefNoUnique").ToString, "Old RefNoUnique: " & rstTemp("RefNoUnique").ToString, RefNoUnique, "New RefNoUnique: " & RefNoUnique, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "RefNoUnique", rstTemp("RefNoUnique").ToString, "Old RefNoUnique: " & rstTemp("RefNoUnique").ToString, RefNoUnique, "New RefNoUnique: " & RefNoUnique, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                         End If
                         If AllowHis Then
                             If rstTemp("Descr").ToString.Trim.ToUpper <> CStr("" & Descr).Trim.ToUpper Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Descr", rstTemp("Descr").ToString, "Old Descr: " & rstTemp("Descr").ToString, Descr, "New Descr: " & Descr, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Descr", rstTemp("Descr").ToString, "Old Descr: " & rstTemp("Descr").ToString, Descr, "New Descr: " & Descr, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                         End If
                         ' The three voucher columns are assigned together after their checks.
@@ -138,7 +138,7 @@ Partial Public Class bStatistics
                     Else
                         If AllowHis Then
                             If rstTemp("Descr").ToString.Trim.ToUpper <> CStr("" & Descr).Trim.ToUpper Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Descr", rstTemp("Descr").ToString, "Old Descr: " & rstTemp("Descr").ToString, Descr, "New Descr: " & Descr, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Descr", rstTemp("Descr").ToString, "Old Descr: " & rstTemp("Descr").ToString, Descr, "New Descr: " & Descr, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                         End If
                         ' The default description column for tables not matched above. Empty
@@ -192,7 +192,7 @@ Partial Public Class bStatistics
                         If PEnUS = 0 Then
                             If AllowHis Then
                                 If rstTemp("LangId").ToString.Trim.ToUpper <> CStr("" & sLanguage).Trim.ToUpper Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "LangId", rstTemp("LangId").ToString, "Old LangId: " & rstTemp("LangId").ToString, sLanguage, "New LangId: " & sLanguage, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "LangId", rstTemp("LangId").ToString, "Old LangId: " & rstTemp("LangId").ToString, sLanguage, "New LangId: " & sLanguage, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             ' An empty culture name is stored as DBNull.
@@ -200,7 +200,7 @@ Partial Public Class bStatistics
                         Else
                             If AllowHis Then
                                 If rstTemp("LangId").ToString.Trim.ToUpper <> CStr("" & "en-US").Trim.ToUpper Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "LangId", rstTemp("LangId").ToString, "Old LangId: " & rstTemp("LangId").ToString, "en-US", "New LangId: en-US", 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "LangId", rstTemp("LangId").ToString, "Old LangId: " & rstTemp("LangId").ToString, "en-US", "New LangId: en-US", 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             ' Any nonzero PEnUS fixes LangId at "en-US".
@@ -213,38 +213,38 @@ Partial Public Class bStatistics
                         Case iEnumClass.spStatictics.cSecurity
                             If AllowHis Then
                                 If Val(rstTemp("StockRequired").ToString) <> StockRequired Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "StockRequired", Val(rstTemp("StockRequired").ToString), "Old StockRequired: " & Val(rstTemp("StockRequired").ToString), StockRequired, "New StockRequired: " & StockRequired, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "StockRequired", Val(rstTemp("StockRequired").ToString), "Old StockRequired: " & Val(rstTemp("StockRequired").ToString), StockRequired, "New StockRequired: " & StockRequired, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("StockRequired") = StockRequired
                         Case iEnumClass.spStatictics.cKyc
                             If AllowHis Then
                                 If Val(rstTemp("BaseCode").ToString) <> BaseCode Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "BaseCode", Val(rstTemp("BaseCode").ToString), "Old BaseCode: " & Val(rstTemp("BaseCode").ToString), BaseCode, "New BaseCode: " & BaseCode, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "BaseCode", Val(rstTemp("BaseCode").ToString), "Old BaseCode: " & Val(rstTemp("BaseCode").ToString), BaseCode, "New BaseCode: " & BaseCode, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("BaseCode") = BaseCode
                             If AllowHis Then
                                 If Val(rstTemp("InsuranceReqd").ToString) <> InsuranceReqd Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "InsuranceReqd", Val(rstTemp("InsuranceReqd").ToString), "Old InsuranceReqd: " & Val(rstTemp("InsuranceReqd").ToString), InsuranceReqd, "New InsuranceReqd: " & InsuranceReqd, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "InsuranceReqd", Val(rstTemp("InsuranceReqd").ToString), "Old InsuranceReqd: " & Val(rstTemp("InsuranceReqd").ToString), InsuranceReqd, "New InsuranceReqd: " & InsuranceReqd, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("InsuranceReqd") = InsuranceReqd
                             If AllowHis Then
                                 If Val(rstTemp("DisplayCode").ToString) <> DisplayCode Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "DisplayCode", Val(rstTemp("DisplayCode").ToString), "Old DisplayCode: " & Val(rstTemp("DisplayCode").ToString), DisplayCode, "New DisplayCode: " & DisplayCode, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "DisplayCode", Val(rstTemp("DisplayCode").ToString), "Old DisplayCode: " & Val(rstTemp("DisplayCode").ToString), DisplayCode, "New DisplayCode: " & DisplayCode, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("DisplayCode") = DisplayCode
                             If AllowHis Then
                                 If Val(rstTemp("TODENTRYALLOWED").ToString) <> TODENTRYALLOWED Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "TODENTRYALLOWED", Val(rstTemp("TODENTRYALLOWED").ToString), "Old TODENTRYALLOWED: " & Val(rstTemp("TODENTRYALLOWED").ToString), TODENTRYALLOWED, "New TODENTRYALLOWED: " & TODENTRYALLOWED, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "TODENTRYALLOWED", Val(rstTemp("TODENTRYALLOWED").ToString), "Old TODENTRYALLOWED: " & Val(rstTemp("TODENTRYALLOWED").ToString), TODENTRYALLOWED, "New TODENTRYALLOWED: " & TODENTRYALLOWED, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("TODENTRYALLOWED") = TODENTRYALLOWED
                             If AllowHis Then
                                 If Val(rstTemp("InspectionReqd").ToString) <> InspectionReqd Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "InspectionReqd", Val(rstTemp("InspectionReqd").ToString), "Old InspectionReqd: " & Val(rstTemp("InspectionReqd").ToString), InspectionReqd, "New InspectionReqd: " & InspectionReqd, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "InspectionReqd", Val(rstTemp("InspectionReqd").ToString), "Old InspectionReqd: " & Val(rstTemp("InspectionReqd").ToString), InspectionReqd, "New InspectionReqd: " & InspectionReqd, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("InspectionReqd") = InspectionReqd
@@ -265,94 +265,94 @@ Partial Public Class bStatistics
                         Case iEnumClass.spStatictics.cInterest
                             If AllowHis Then
                                 If Val(rstTemp("LowerAge").ToString) <> LowerAge Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "LowerAge", Val(rstTemp("LowerAge").ToString), "Old LowerAge: " & Val(rstTemp("LowerAge").ToString), LowerAge, "New LowerAge: " & LowerAge, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "LowerAge", Val(rstTemp("LowerAge").ToString), "Old LowerAge: " & Val(rstTemp("LowerAge").ToString), LowerAge, "New LowerAge: " & LowerAge, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("LowerAge") = LowerAge
                             If AllowHis Then
                                 If Val(rstTemp("HigherAge").ToString) <> HigherAge Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "HigherAge", Val(rstTemp("HigherAge").ToString), "Old HigherAge: " & Val(rstTemp("HigherAge").ToString), HigherAge, "New HigherAge: " & HigherAge, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "HigherAge", Val(rstTemp("HigherAge").ToString), "Old HigherAge: " & Val(rstTemp("HigherAge").ToString), HigherAge, "New HigherAge: " & HigherAge, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("HigherAge") = HigherAge
                             If AllowHis Then
                                 If Val(rstTemp("Joint").ToString) <> IsJoint Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Joint", Val(rstTemp("Joint").ToString), "Old IsJoint: " & Val(rstTemp("Joint").ToString), IsJoint, "New IsJoint: " & IsJoint, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Joint", Val(rstTemp("Joint").ToString), "Old IsJoint: " & Val(rstTemp("Joint").ToString), IsJoint, "New IsJoint: " & IsJoint, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("Joint") = IsJoint
                             If AllowHis Then
                                 If Val(rstTemp("Minor").ToString) <> IsMinor Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Minor", Val(rstTemp("Minor").ToString), "Old IsMinor: " & Val(rstTemp("Minor").ToString), IsMinor, "New IsMinor: " & IsMinor, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Minor", Val(rstTemp("Minor").ToString), "Old IsMinor: " & Val(rstTemp("Minor").ToString), IsMinor, "New IsMinor: " & IsMinor, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("Minor") = IsMinor
                         Case iEnumClass.spStatictics.Religion
                             If AllowHis Then
                                 If Val(rstTemp("ReligionCode").ToString) <> ReligionCode Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "ReligionCode", Val(rstTemp("ReligionCode").ToString), "Old ReligionCode: " & Val(rstTemp("ReligionCode").ToString), ReligionCode, "New ReligionCode: " & ReligionCode, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "ReligionCode", Val(rstTemp("ReligionCode").ToString), "Old ReligionCode: " & Val(rstTemp("ReligionCode").ToString), ReligionCode, "New ReligionCode: " & ReligionCode, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("ReligionCode") = ReligionCode
                         Case iEnumClass.spStatictics.Relation
                             If AllowHis Then
                                 If Val(rstTemp("RelationWithMinor").ToString) <> RelationWithMinor Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "RelationWithMinor", Val(rstTemp("RelationWithMinor").ToString), "Old RelationWithMinor: " & Val(rstTemp("RelationWithMinor").ToString), RelationWithMinor, "New RelationWithMinor: " & RelationWithMinor, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "RelationWithMinor", Val(rstTemp("RelationWithMinor").ToString), "Old RelationWithMinor: " & Val(rstTemp("RelationWithMinor").ToString), RelationWithMinor, "New RelationWithMinor: " & RelationWithMinor, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("RelationWithMinor") = RelationWithMinor
                             If AllowHis Then
                                 If Val(rstTemp("MultipleRelation").ToString) <> MultipleRelation Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "MultipleRelation", Val(rstTemp("MultipleRelation").ToString), "Old MultipleRelation: " & Val(rstTemp("MultipleRelation").ToString), MultipleRelation, "New MultipleRelation: " & MultipleRelation, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "MultipleRelation", Val(rstTemp("MultipleRelation").ToString), "Old MultipleRelation: " & Val(rstTemp("MultipleRelation").ToString), MultipleRelation, "New MultipleRelation: " & MultipleRelation, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("MultipleRelation") = MultipleRelation
                         Case iEnumClass.spStatictics.cCustomerProfile
                             If AllowHis Then
                                 If Math.Abs(IIf(IsDBNull(rstTemp("Applicable")), 0, rstTemp("Applicable"))) <> Applicable Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Applicable", Val(rstTemp("Applicable").ToString), "Old Applicable: " & Val(rstTemp("Applicable").ToString), Applicable, "New Applicable: " & Applicable, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Applicable", Val(rstTemp("Applicable").ToString), "Old Applicable: " & Val(rstTemp("Applicable").ToString), Applicable, "New Applicable: " & Applicable, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("Applicable") = Applicable
                             If AllowHis Then
                                 If Math.Abs(IIf(IsDBNull(rstTemp("Monthly")), 0, rstTemp("Monthly"))) <> Monthly Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Monthly", Val(rstTemp("Monthly").ToString), "Old Monthly: " & Val(rstTemp("Monthly").ToString), Monthly, "New Monthly: " & Monthly, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Monthly", Val(rstTemp("Monthly").ToString), "Old Monthly: " & Val(rstTemp("Monthly").ToString), Monthly, "New Monthly: " & Monthly, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("Monthly") = Monthly
                             If AllowHis Then
                                 If Math.Abs(IIf(IsDBNull(rstTemp("Quarterly")), 0, rstTemp("Quarterly"))) <> Quarterly Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Quarterly", Val(rstTemp("Quarterly").ToString), "Old Quarterly: " & Val(rstTemp("Quarterly").ToString), Quarterly, "New Quarterly: " & Quarterly, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Quarterly", Val(rstTemp("Quarterly").ToString), "Old Quarterly: " & Val(rstTemp("Quarterly").ToString), Quarterly, "New Quarterly: " & Quarterly, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("Quarterly") = Quarterly
                             If AllowHis Then
                                 If Math.Abs(IIf(IsDBNull(rstTemp("HalfYearly")), 0, rstTemp("HalfYearly"))) <> HalfYearly Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "HalfYearly", Val(rstTemp("HalfYearly").ToString), "Old HalfYearly: " & Val(rstTemp("HalfYearly").ToString), HalfYearly, "New HalfYearly: " & HalfYearly, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "HalfYearly", Val(rstTemp("HalfYearly").ToString), "Old HalfYearly: " & Val(rstTemp("HalfYearly").ToString), HalfYearly, "New HalfYearly: " & HalfYearly, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("HalfYearly") = HalfYearly
                             If AllowHis Then
                                 If Math.Abs(IIf(IsDBNull(rstTemp("Yearly")), 0, rstTemp("Yearly"))) <> Yearly Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Yearly", Val(rstTemp("Yearly").ToString), "Old Yearly: " & Val(rstTemp("Yearly").ToString), Yearly, "New Yearly: " & Yearly, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Yearly", Val(rstTemp("Yearly").ToString), "Old Yearly: " & Val(rstTemp("Yearly").ToString), Yearly, "New Yearly: " & Yearly, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("Yearly") = Yearly
                             If AllowHis Then
                                 If Math.Abs(IIf(IsDBNull(rstTemp("OnMaturity")), 0, rstTemp("OnMaturity"))) <> OnMaturity Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "OnMaturity", Val(rstTemp("OnMaturity").ToString), "Old OnMaturity: " & Val(rstTemp("OnMaturity").ToString), OnMaturity, "New OnMaturity: " & OnMaturity, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "OnMaturity", Val(rstTemp("OnMaturity").ToString), "Old OnMaturity: " & Val(rstTemp("OnMaturity").ToString), OnMaturity, "New OnMaturity: " & OnMaturity, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("OnMaturity") = OnMaturity
                             If AllowHis Then
                                 If Math.Abs(IIf(IsDBNull(rstTemp("Staff")), 0, rstTemp("Staff"))) <> Staff Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Staff", Val(rstTemp("Staff").ToString), "Old Staff: " & Val(rstTemp("Staff").ToString), Staff, "New Staff: " & Staff, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Staff", Val(rstTemp("Staff").ToString), "Old Staff: " & Val(rstTemp("Staff").ToString), Staff, "New Staff: " & Staff, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("Staff") = Staff
                             If AllowHis Then
                                 If Math.Abs(IIf(IsDBNull(rstTemp("SeniorCitizen")), 0, rstTemp("SeniorCitizen"))) <> SeniorCitizen Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "SeniorCitizen", Val(rstTemp("SeniorCitizen").ToString), "Old SeniorCitizen: " & Val(rstTemp("SeniorCitizen").ToString), SeniorCitizen, "New SeniorCitizen: " & SeniorCitizen, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "SeniorCitizen", Val(rstTemp("SeniorCitizen").ToString), "Old SeniorCitizen: " & Val(rstTemp("SeniorCitizen").ToString), SeniorCitizen, "New SeniorCitizen: " & SeniorCitizen, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("SeniorCitizen") = SeniorCitizen
@@ -361,108 +361,108 @@ Partial Public Class bStatistics
                         Case iEnumClass.spStatictics.cProductCode
                             If AllowHis Then
                                 If Val(rstTemp("StartCode").ToString) <> StartCode Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "StartCode", Val(rstTemp("StartCode").ToString), "Old StartCode: " & Val(rstTemp("StartCode").ToString), StartCode, "New StartCode: " & StartCode, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "StartCode", Val(rstTemp("StartCode").ToString), "Old StartCode: " & Val(rstTemp("StartCode").ToString), StartCode, "New StartCode: " & StartCode, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("StartCode") = StartCode
                             If AllowHis Then
                                 If Val(rstTemp("EndCode").ToString) <> EndCode Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "EndCode", Val(rstTemp("EndCode").ToString), "Old EndCode: " & Val(rstTemp("EndCode").ToString), EndCode, "New EndCode: " & EndCode, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "EndCode", Val(rstTemp("EndCode").ToString), "Old EndCode: " & Val(rstTemp("EndCode").ToString), EndCode, "New EndCode: " & EndCode, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("EndCode") = EndCode
                             If AllowHis Then
                                 If Val(rstTemp("DisplayCode").ToString) <> DisplayCode Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "DisplayCode", Val(rstTemp("DisplayCode").ToString), "Old DisplayCode: " & Val(rstTemp("DisplayCode").ToString), DisplayCode, "New DisplayCode: " & DisplayCode, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "DisplayCode", Val(rstTemp("DisplayCode").ToString), "Old DisplayCode: " & Val(rstTemp("DisplayCode").ToString), DisplayCode, "New DisplayCode: " & DisplayCode, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("DisplayCode") = DisplayCode
                             If AllowHis Then
                                 If Val(rstTemp("MRTPCode").ToString) <> MRTPCode Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "MRTPCode", Val(rstTemp("MRTPCode").ToString), "Old MRTPCode: " & Val(rstTemp("MRTPCode").ToString), MRTPCode, "New MRTPCode: " & MRTPCode, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "MRTPCode", Val(rstTemp("MRTPCode").ToString), "Old MRTPCode: " & Val(rstTemp("MRTPCode").ToString), MRTPCode, "New MRTPCode: " & MRTPCode, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("MRTPCode") = MRTPCode
                             If AllowHis Then
                                 If Val(rstTemp("WeakerCodeReq").ToString) <> WeakerCodeReq Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "WeakerCodeReq", Val(rstTemp("WeakerCodeReq").ToString), "Old WeakerCodeReq: " & Val(rstTemp("WeakerCodeReq").ToString), WeakerCodeReq, "New WeakerCodeReq: " & WeakerCodeReq, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "WeakerCodeReq", Val(rstTemp("WeakerCodeReq").ToString), "Old WeakerCodeReq: " & Val(rstTemp("WeakerCodeReq").ToString), WeakerCodeReq, "New WeakerCodeReq: " & WeakerCodeReq, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("WeakerCodeReq") = WeakerCodeReq
                             If AllowHis Then
                                 If Val(rstTemp("RiskScore").ToString) <> RiskScore Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "RiskScore", Val(rstTemp("RiskScore").ToString), "Old RiskScore: " & Val(rstTemp("RiskScore").ToString), RiskScore, "New RiskScore: " & RiskScore, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "RiskScore", Val(rstTemp("RiskScore").ToString), "Old RiskScore: " & Val(rstTemp("RiskScore").ToString), RiskScore, "New RiskScore: " & RiskScore, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("RiskScore") = RiskScore
                             If AllowHis Then
                                 If Val(rstTemp("RiskType").ToString) <> RiskType Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "RiskType", Val(rstTemp("RiskType").ToString), "Old RiskType: " & Val(rstTemp("RiskType").ToString), RiskType, "New RiskType: " & RiskType, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "RiskType", Val(rstTemp("RiskType").ToString), "Old RiskType: " & Val(rstTemp("RiskType").ToString), RiskType, "New RiskType: " & RiskType, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("RiskType") = RiskType
                         Case iEnumClass.spStatictics.cOtherProductCode
                             If AllowHis Then
                                 If Val(rstTemp("StartCode").ToString) <> StartCode Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "StartCode", Val(rstTemp("StartCode").ToString), "Old StartCode: " & Val(rstTemp("StartCode").ToString), StartCode, "New StartCode: " & StartCode, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "StartCode", Val(rstTemp("StartCode").ToString), "Old StartCode: " & Val(rstTemp("StartCode").ToString), StartCode, "New StartCode: " & StartCode, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("StartCode") = StartCode
                             If AllowHis Then
                                 If Val(rstTemp("EndCode").ToString) <> EndCode Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "EndCode", Val(rstTemp("EndCode").ToString), "Old EndCode: " & Val(rstTemp("EndCode").ToString), EndCode, "New EndCode: " & EndCode, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "EndCode", Val(rstTemp("EndCode").ToString), "Old EndCode: " & Val(rstTemp("EndCode").ToString), EndCode, "New EndCode: " & EndCode, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("EndCode") = EndCode
                         Case iEnumClass.spStatictics.cClientType
                             If AllowHis Then
                                 If Val(rstTemp("ClientType").ToString) <> ClientType Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "ClientType", Val(rstTemp("ClientType").ToString), "Old ClientType: " & Val(rstTemp("ClientType").ToString), ClientType, "New ClientType: " & ClientType, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "ClientType", Val(rstTemp("ClientType").ToString), "Old ClientType: " & Val(rstTemp("ClientType").ToString), ClientType, "New ClientType: " & ClientType, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("ClientType") = ClientType
                         Case iEnumClass.spStatictics.cBullion
                             If AllowHis Then
                                 If Val(rstTemp("BullionType").ToString) <> BullionType Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "BullionType", Val(rstTemp("BullionType").ToString), "Old BullionType: " & Val(rstTemp("BullionType").ToString), BullionType, "New BullionType: " & BullionType, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "BullionType", Val(rstTemp("BullionType").ToString), "Old BullionType: " & Val(rstTemp("BullionType").ToString), BullionType, "New BullionType: " & BullionType, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("BullionType") = BullionType
                         Case iEnumClass.spStatictics.cNationality
                             If AllowHis Then
                                 If rstTemp("Nationality").ToString.Trim.ToUpper <> CStr("" & Nationality).Trim.ToUpper Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Nationality", rstTemp("Nationality").ToString.Trim, "Old Nationality: " & rstTemp("Nationality").ToString.Trim, CStr("" & Nationality).Trim, "New Nationality: " & CStr("" & Nationality).Trim, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Nationality", rstTemp("Nationality").ToString.Trim, "Old Nationality: " & rstTemp("Nationality").ToString.Trim, CStr("" & Nationality).Trim, "New Nationality: " & CStr("" & Nationality).Trim, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("Nationality") = Nationality
                             If AllowHis Then
                                 If rstTemp("NameLocal").ToString.Trim.ToUpper <> CStr("" & NameLocal).Trim.ToUpper Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "NameLocal", rstTemp("NameLocal").ToString.Trim, "Old NameLocal: " & rstTemp("NameLocal").ToString.Trim, CStr("" & NameLocal).Trim, "New NameLocal: " & CStr("" & NameLocal).Trim, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "NameLocal", rstTemp("NameLocal").ToString.Trim, "Old NameLocal: " & rstTemp("NameLocal").ToString.Trim, CStr("" & NameLocal).Trim, "New NameLocal: " & CStr("" & NameLocal).Trim, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("NameLocal") = NameLocal
                             If AllowHis Then
                                 If rstTemp("ShortCode").ToString.Trim.ToUpper <> CStr("" & ShortCode).Trim.ToUpper Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "ShortCode", rstTemp("ShortCode").ToString.Trim, "Old ShortCode: " & rstTemp("ShortCode").ToString.Trim, CStr("" & ShortCode).Trim, "New ShortCode: " & CStr("" & ShortCode).Trim, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "ShortCode", rstTemp("ShortCode").ToString.Trim, "Old ShortCode: " & rstTemp("ShortCode").ToString.Trim, CStr("" & ShortCode).Trim, "New ShortCode: " & CStr("" & ShortCode).Trim, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("ShortCode") = ShortCode
                         Case iEnumClass.spStatictics.cPrimeLendingRate
                             If AllowHis Then
                                 If Val(rstTemp("Limit").ToString) <> CDbl(Limit) Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Limit", Val(rstTemp("Limit").ToString), "Old Limit: " & Val(rstTemp("Limit").ToString), Limit, "New Limit: " & Limit, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Limit", Val(rstTemp("Limit").ToString), "Old Limit: " & Val(rstTemp("Limit").ToString), Limit, "New Limit: " & Limit, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("Limit") = Limit
                             If AllowHis Then
                                 If Val(rstTemp("Rate").ToString) <> CDbl(Rate) Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Rate", Val(rstTemp("Rate").ToString), "Old Rate: " & Val(rstTemp("Rate").ToString), Rate, "New Rate: " & Rate, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Rate", Val(rstTemp("Rate").ToString), "Old Rate: " & Val(rstTemp("Rate").ToString), Rate, "New Rate: " & Rate, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("Rate") = Rate
                             If AllowHis Then
                                 If Val(rstTemp("Member").ToString) <> Member Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Member", Val(rstTemp("Member").ToString), "Old Member: " & Val(rstTemp("Member").ToString), Member, "New Member: " & Member, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Member", Val(rstTemp("Member").ToString), "Old Member: " & Val(rstTemp("Member").ToString), Member, "New Member: " & Member, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("Member") = Member
@@ -471,7 +471,7 @@ Partial Public Class bStatistics
                         Case iEnumClass.spStatictics.cCreditCardLimit
                             If AllowHis Then
                                 If Val(rstTemp("Indicator").ToString) <> Indicator Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Indicator", Val(rstTemp("Indicator").ToString), "Old Indicator: " & Val(rstTemp("Indicator").ToString), Indicator, "New Indicator: " & Indicator, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Indicator", Val(rstTemp("Indicator").ToString), "Old Indicator: " & Val(rstTemp("Indicator").ToString), Indicator, "New Indicator: " & Indicator, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("Indicator") = Indicator
@@ -480,14 +480,14 @@ Partial Public Class bStatistics
                                 If Val(rstTemp("CompCode").ToString) <> InsuranceCompanyCode Then
                                     ' The insurance company code goes into CompCode, while its
                                     ' description went into Name above.
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "CompCode", Val(rstTemp("CompCode").ToString), "Old InsuranceCompanyCode: " & Val(rstTemp("CompCode").ToString), InsuranceCompanyCode, "New InsuranceCompanyCode: " & InsuranceCompanyCode, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "CompCode", Val(rstTemp("CompCode").ToString), "Old InsuranceCompanyCode: " & Val(rstTemp("CompCode").ToString), InsuranceCompanyCode, "New InsuranceCompanyCode: " & InsuranceCompanyCode, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("CompCode") = InsuranceCompanyCode
                         Case iEnumClass.spStatictics.cCompanyShareholderAssociation
                             If AllowHis Then
                                 If rstTemp("PositionInCompany").ToString.Trim.ToUpper <> CStr("" & PositionInCompany).Trim.ToUpper Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "PositionInCompany", rstTemp("PositionInCompany").ToString.Trim, "Old PositionInCompany: " & rstTemp("PositionInCompany").ToString.Trim, CStr("" & PositionInCompany).Trim, "New PositionInCompany: " & CStr("" & PositionInCompany).Trim, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "PositionInCompany", rstTemp("PositionInCompany").ToString.Trim, "Old PositionInCompany: " & rstTemp("PositionInCompany").ToString.Trim, CStr("" & PositionInCompany).Trim, "New PositionInCompany: " & CStr("" & PositionInCompany).Trim, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("PositionInCompany") = PositionInCompany
@@ -495,7 +495,7 @@ Partial Public Class bStatistics
                                 If Val(rstTemp("CustNo").ToString) <> CustNo Then
                                     ' CustNo is compared numerically through Val but recorded
                                     ' as trimmed text.
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "CustNo", rstTemp("CustNo").ToString.Trim, "Old CustNo: " & rstTemp("CustNo").ToString.Trim, CStr("" & CustNo).Trim, "New CustNo: " & CStr("" & CustNo).Trim, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "CustNo", rstTemp("CustNo").ToString.Trim, "Old CustNo: " & rstTemp("CustNo").ToString.Trim, CStr("" & CustNo).Trim, "New CustNo: " & CStr("" & CustNo).Trim, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("CustNo") = CustNo
@@ -505,14 +505,14 @@ Partial Public Class bStatistics
                         Case iEnumClass.spStatictics.cCity
                             If AllowHis Then
                                 If Val(rstTemp("CityCode").ToString) <> City Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "CityCode", Val(rstTemp("CityCode").ToString), "Old City: " & Val(rstTemp("CityCode").ToString), City, "New City: " & City, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "CityCode", Val(rstTemp("CityCode").ToString), "Old City: " & Val(rstTemp("CityCode").ToString), City, "New City: " & City, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("CityCode") = City
                         Case iEnumClass.spStatictics.cChargeType
                             If AllowHis Then
                                 If Val(rstTemp("PLACNo").ToString) <> PLACNo Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "PLACNo", Val(rstTemp("PLACNo").ToString), "Old PLACNo: " & Val(rstTemp("PLACNo").ToString), PLACNo, "New PLACNo: " & PLACNo, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "PLACNo", Val(rstTemp("PLACNo").ToString), "Old PLACNo: " & Val(rstTemp("PLACNo").ToString), PLACNo, "New PLACNo: " & PLACNo, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             ' ChargesNo is set only on insert. On update it is left as stored,
@@ -521,7 +521,7 @@ Partial Public Class bStatistics
                             rstTemp("PLAcNo") = PLACNo
                             If AllowHis Then
                                 If Val(rstTemp("Opr").ToString) <> Opr Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Opr", Val(rstTemp("Opr").ToString), "Old Opr: " & Val(rstTemp("Opr").ToString), Opr, "New Opr: " & Opr, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Opr", Val(rstTemp("Opr").ToString), "Old Opr: " & Val(rstTemp("Opr").ToString), Opr, "New Opr: " & Opr, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("Opr") = Opr
@@ -530,7 +530,7 @@ Partial Public Class bStatistics
                             rstTemp("EntryTime") = EntryTime
                             If AllowHis Then
                                 If Val(rstTemp("Status").ToString) <> Status Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Status", Val(rstTemp("Status").ToString), "Old Status: " & Val(rstTemp("Status").ToString), Status, "New Status: " & Status, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Status", Val(rstTemp("Status").ToString), "Old Status: " & Val(rstTemp("Status").ToString), Status, "New Status: " & Status, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("Status") = Status
@@ -539,21 +539,21 @@ Partial Public Class bStatistics
                         Case iEnumClass.spStatictics.cIBCompanyTable, iEnumClass.spStatictics.cGuaranteeType, iEnumClass.spStatictics.cInstitution, iEnumClass.spStatictics.cPilgrims, iEnumClass.spStatictics.cTFCompanyTable, iEnumClass.spStatictics.cHolidayMaintenance
                             If AllowHis Then
                                 If Val(rstTemp("GLAccountNo").ToString) <> GLACNo Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "GLAccountNo", Val(rstTemp("GLAccountNo").ToString), "Old GLAccountNo: " & Val(rstTemp("GLAccountNo").ToString), GLACNo, "New GLAccountNo: " & GLACNo, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "GLAccountNo", Val(rstTemp("GLAccountNo").ToString), "Old GLAccountNo: " & Val(rstTemp("GLAccountNo").ToString), GLACNo, "New GLAccountNo: " & GLACNo, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("GLAccountNo") = GLACNo
                         Case iEnumClass.spStatictics.Occupation
                             If AllowHis Then
                                 If Val(rstTemp("OccupationCode").ToString) <> OccupationCode Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "OccupationCode", Val(rstTemp("OccupationCode").ToString), "Old OccupationCode: " & Val(rstTemp("OccupationCode").ToString), OccupationCode, "New OccupationCode: " & OccupationCode, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "OccupationCode", Val(rstTemp("OccupationCode").ToString), "Old OccupationCode: " & Val(rstTemp("OccupationCode").ToString), OccupationCode, "New OccupationCode: " & OccupationCode, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("OccupationCode") = OccupationCode
                         Case iEnumClass.spStatictics.cGoodCode
                             If AllowHis Then
                                 If Val(rstTemp("ClassificationCode").ToString) <> ClassificationCode Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "ClassificationCode", Val(rstTemp("ClassificationCode").ToString), "Old ClassificationCode: " & Val(rstTemp("ClassificationCode").ToString), ClassificationCode, "New ClassificationCode: " & ClassificationCode, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "ClassificationCode", Val(rstTemp("ClassificationCode").ToString), "Old ClassificationCode: " & Val(rstTemp("ClassificationCode").ToString), ClassificationCode, "New ClassificationCode: " & ClassificationCode, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("ClassificationCode") = ClassificationCode
@@ -562,51 +562,51 @@ Partial Public Class bStatistics
                             rstTemp("constType") = CatType.Trim
                             If AllowHis Then
                                 If Val(rstTemp("RiskScore").ToString) <> RiskScore Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "RiskScore", Val(rstTemp("RiskScore").ToString), "Old RiskScore: " & Val(rstTemp("RiskScore").ToString), RiskScore, "New RiskScore: " & RiskScore, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "RiskScore", Val(rstTemp("RiskScore").ToString), "Old RiskScore: " & Val(rstTemp("RiskScore").ToString), RiskScore, "New RiskScore: " & RiskScore, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("RiskScore") = RiskScore
                             If AllowHis Then
                                 If Val(rstTemp("RiskType").ToString) <> RiskType Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "RiskType", Val(rstTemp("RiskType").ToString), "Old RiskType: " & Val(rstTemp("RiskType").ToString), RiskType, "New RiskType: " & RiskType, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "RiskType", Val(rstTemp("RiskType").ToString), "Old RiskType: " & Val(rstTemp("RiskType").ToString), RiskType, "New RiskType: " & RiskType, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("RiskType") = RiskType
                         Case iEnumClass.spStatictics.cCardData
                             If AllowHis Then
                                 If Val(rstTemp("CardLimitAmount").ToString) <> CDbl(CardLimitAmount) Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "CardLimitAmount", Val(rstTemp("CardLimitAmount").ToString), "Old CardLimitAmount: " & Val(rstTemp("CardLimitAmount").ToString), CardLimitAmount, "New CardLimitAmount: " & CardLimitAmount, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "CardLimitAmount", Val(rstTemp("CardLimitAmount").ToString), "Old CardLimitAmount: " & Val(rstTemp("CardLimitAmount").ToString), CardLimitAmount, "New CardLimitAmount: " & CardLimitAmount, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("CardLimitAmount") = CardLimitAmount
                             If AllowHis Then
                                 If Val(rstTemp("ExpiryMonths").ToString) <> ExpiryMonths Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "ExpiryMonths", Val(rstTemp("ExpiryMonths").ToString), "Old ExpiryMonths: " & Val(rstTemp("ExpiryMonths").ToString), ExpiryMonths, "New ExpiryMonths: " & ExpiryMonths, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "ExpiryMonths", Val(rstTemp("ExpiryMonths").ToString), "Old ExpiryMonths: " & Val(rstTemp("ExpiryMonths").ToString), ExpiryMonths, "New ExpiryMonths: " & ExpiryMonths, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("ExpiryMonths") = ExpiryMonths
                             If AllowHis Then
                                 If Val(rstTemp("SwitchCode").ToString) <> SwitchCode Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "SwitchCode", Val(rstTemp("SwitchCode").ToString), "Old SwitchCode: " & Val(rstTemp("SwitchCode").ToString), SwitchCode, "New SwitchCode: " & SwitchCode, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "SwitchCode", Val(rstTemp("SwitchCode").ToString), "Old SwitchCode: " & Val(rstTemp("SwitchCode").ToString), SwitchCode, "New SwitchCode: " & SwitchCode, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("SwitchCode") = SwitchCode
                             If AllowHis Then
                                 If Val(rstTemp("LimitCount").ToString) <> LimitCount Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "LimitCount", Val(rstTemp("LimitCount").ToString), "Old LimitCount: " & Val(rstTemp("LimitCount").ToString), LimitCount, "New LimitCount: " & LimitCount, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "LimitCount", Val(rstTemp("LimitCount").ToString), "Old LimitCount: " & Val(rstTemp("LimitCount").ToString), LimitCount, "New LimitCount: " & LimitCount, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("LimitCount") = LimitCount
                             If AllowHis Then
                                 If Val(rstTemp("Active").ToString) <> Active Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Active", Val(rstTemp("Active").ToString), "Old Active: " & Val(rstTemp("Active").ToString), Active, "New Active: " & Active, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Active", Val(rstTemp("Active").ToString), "Old Active: " & Val(rstTemp("Active").ToString), Active, "New Active: " & Active, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("Active") = Active
                         Case iEnumClass.spStatictics.cCustType
                             If AllowHis Then
                                 If Val(rstTemp("CustomerType").ToString) <> CustomerType Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "CustomerType", Val(rstTemp("CustomerType").ToString), "Old CustomerType: " & Val(rstTemp("CustomerType").ToString), CustomerType, "New CustomerType: " & CustomerType, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "CustomerType", Val(rstTemp("CustomerType").ToString), "Old CustomerType: " & Val(rstTemp("CustomerType").ToString), CustomerType, "New CustomerType: " & CustomerType, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("CustomerType") = CustomerType
@@ -616,7 +616,7 @@ Partial Public Class bStatistics
                             If AllowHis Then
                                 ' Type applies only to cEventsTable, not to cNotesEventsTable.
                                 If Val(rstTemp("Type").ToString) <> Type Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Type", Val(rstTemp("Type").ToString), "Old Type : " & Val(rstTemp("Type").ToString), Type, "New Type : " & Type, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Type", Val(rstTemp("Type").ToString), "Old Type : " & Val(rstTemp("Type").ToString), Type, "New Type : " & Type, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("Type") = Type
@@ -626,13 +626,13 @@ Partial Public Class bStatistics
                     If StatCode = iEnumClass.spStatictics.cSector Or StatCode = iEnumClass.spStatictics.cIndustryType Then
                         If AllowHis Then
                             If Val(rstTemp("RiskScore").ToString) <> RiskScore Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "RiskScore", Val(rstTemp("RiskScore").ToString), "Old RiskScore: " & Val(rstTemp("RiskScore").ToString), RiskScore, "New RiskScore: " & RiskScore, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "RiskScore", Val(rstTemp("RiskScore").ToString), "Old RiskScore: " & Val(rstTemp("RiskScore").ToString), RiskScore, "New RiskScore: " & RiskScore, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                         End If
                         rstTemp("RiskScore") = RiskScore
                         If AllowHis Then
                             If Val(rstTemp("RiskType").ToString) <> RiskType Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "RiskType", Val(rstTemp("RiskType").ToString), "Old RiskType: " & Val(rstTemp("RiskType").ToString), RiskType, "New RiskType: " & RiskType, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "RiskType", Val(rstTemp("RiskType").ToString), "Old RiskType: " & Val(rstTemp("RiskType").ToString), RiskType, "New RiskType: " & RiskType, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                         End If
                         rstTemp("RiskType") = RiskType
@@ -712,7 +712,7 @@ Partial Public Class bStatistics
                         ' stored DBNull reads as "" through ToString, and "" & Descr turns
                         ' Nothing into "", so null on both sides also counts as no change.
                         If rstTemp("Name").ToString.Trim.ToUpper <> CStr("" & Descr).Trim.ToUpper Then
-                            objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Name", rstTemp("Name").ToString, "Old Name: " & rstTemp("Name").ToString, Descr, "New Name: " & Descr, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                            objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Name", rstTemp("Name").ToString, "Old Name: " & rstTemp("Name").ToString, Descr, "New Name: " & Descr, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                         End If
                         ' For insurance company and shareholder association tables the
                         ' description goes into Name, not Descr. An empty Descr is stored as
@@ -720,7 +720,7 @@ Partial Public Class bStatistics
                         rstTemp("Name") = IIf(Descr = "", DBNull.Value, Descr)
                     ElseIf StatCode = iEnumClass.spStatictics.cChargeType Then
                         If rstTemp("Charges").ToString.Trim.ToUpper <> CStr("" & Charges).Trim.ToUpper Then
-                            objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Charges", rstTemp("Charges").ToString, "Old Charges: " & rstTemp("Charges").ToString, Charges, "New Name: " & Charges, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                            objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Charges", rstTemp("Charges").ToString, "Old Charges: " & rstTemp("Charges").ToString, Charges, "New Name: " & Charges, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                         End If
                         ' On update the Charges text is stored exactly as given, with no
                         ' DBNull for empty text.
@@ -730,29 +730,29 @@ Partial Public Class bStatistics
                         ' value is stored as given, so empty text stays empty rather than
                         ' becoming DBNull.
                         If rstTemp("companyname").ToString.Trim.ToUpper <> CStr("" & IBCompanyName).Trim.ToUpper Then
-                            objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "companyname", rstTemp("companyname").ToString, "Old companyname: " & rstTemp("companyname").ToString, IBCompanyName, "New companyname: " & IBCompanyName, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                            objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "companyname", rstTemp("companyname").ToString, "Old companyname: " & rstTemp("companyname").ToString, IBCompanyName, "New companyname: " & IBCompanyName, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                         End If
                         rstTemp("companyname") = IBCompanyName
                     ElseIf StatCode = iEnumClass.spStatictics.cGuaranteeType Then
                         If rstTemp("GuaranteeType").ToString.Trim.ToUpper <> CStr("" & GuaranteeType).Trim.ToUpper Then
-                            objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "GuaranteeType", rstTemp("GuaranteeType").ToString, "Old GuaranteeType: " & rstTemp("GuaranteeType").ToString, GuaranteeType, "New GuaranteeType: " & GuaranteeType, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                            objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "GuaranteeType", rstTemp("GuaranteeType").ToString, "Old GuaranteeType: " & rstTemp("GuaranteeType").ToString, GuaranteeType, "New GuaranteeType: " & GuaranteeType, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                         End If
                         rstTemp("GuaranteeType") = GuaranteeType
                     ElseIf StatCode = iEnumClass.spStatictics.cInstitution Then
                         If rstTemp("institutionname").ToString.Trim.ToUpper <> CStr("" & IBInstitutionName).Trim.ToUpper Then
-                            objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "institutionname", rstTemp("institutionname").ToString, "Old institutionname: " & rstTemp("institutionname").ToString, IBInstitutionName, "New institutionname: " & IBInstitutionName, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                            objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "institutionname", rstTemp("institutionname").ToString, "Old institutionname: " & rstTemp("institutionname").ToString, IBInstitutionName, "New institutionname: " & IBInstitutionName, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                         End If
                         rstTemp("institutionname") = IBInstitutionName
                     ElseIf StatCode = iEnumClass.spStatictics.cPilgrims Then
                         If rstTemp("Pilgrimname").ToString.Trim.ToUpper <> CStr("" & IBPilgrimName).Trim.ToUpper Then
-                            objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Pilgrimname", rstTemp("Pilgrimname").ToString, "Old Pilgrimname: " & rstTemp("Pilgrimname").ToString, IBPilgrimName, "New Pilgrimname: " & IBPilgrimName, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                            objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Pilgrimname", rstTemp("Pilgrimname").ToString, "Old Pilgrimname: " & rstTemp("Pilgrimname").ToString, IBPilgrimName, "New Pilgrimname: " & IBPilgrimName, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                         End If
                         rstTemp("Pilgrimname") = IBPilgrimName
                     ElseIf StatCode = iEnumClass.spStatictics.cEventsTable Or StatCode = iEnumClass.spStatictics.cNotesEventsTable Then
                         ' Events and notes-events tables keep their text in Description. An
                         ' empty Descr is stored as empty text, not DBNull.
                         If rstTemp("Description").ToString.Trim.ToUpper <> CStr("" & Descr).Trim.ToUpper Then
-                            objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Description", rstTemp("Description").ToString, "Old Description: " & rstTemp("Description").ToString, Descr, "New Description: " & Descr, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                            objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Description", rstTemp("Description").ToString, "Old Description: " & rstTemp("Description").ToString, Descr, "New Description: " & Descr, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                         End If
                         rstTemp("Description") = Descr
                     ElseIf StatCode = iEnumClass.spStatictics.cVouchers Then
@@ -761,16 +761,16 @@ Partial Public Class bStatistics
                         ' new value of 0 and adds no entry. The history entry still records
                         ' the raw stored text, not the Val result.
                         If Val(rstTemp("RefNoRequired").ToString) <> RefNoRequired Then
-                            objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "RefNoRequired", rstTemp("RefNoRequired").ToString, "Old RefNoRequired: " & rstTemp("RefNoRequired").ToString, RefNoRequired, "New RefNoRequired: " & RefNoRequired, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                            objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "RefNoRequired", rstTemp("RefNoRequired").ToString, "Old RefNoRequired: " & rstTemp("RefNoRequired").ToString, RefNoRequired, "New RefNoRequired: " & RefNoRequired, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                         End If
                         If Val(rstTemp("RefNoUnique").ToString) <> RefNoUnique Then
-                            objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "RefNoUnique", rstTemp("RefNoUnique").ToString, "Old RefNoUnique: " & rstTemp("RefNoUnique").ToString, RefNoUnique, "New RefNoUnique: " & RefNoUnique, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                            objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "RefNoUnique", rstTemp("RefNoUnique").ToString, "Old RefNoUnique: " & rstTemp("RefNoUnique").ToString, RefNoUnique, "New RefNoUnique: " & RefNoUnique, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                         End If
                         ' All three voucher comparisons run before any of the three columns is
                         ' assigned. This way each comparison sees the stored value and none
                         ' sees a value already changed in this call.
                         If rstTemp("Descr").ToString.Trim.ToUpper <> CStr("" & Descr).Trim.ToUpper Then
-                            objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Descr", rstTemp("Descr").ToString, "Old Descr: " & rstTemp("Descr").ToString, Descr, "New Descr: " & Descr, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                            objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Descr", rstTemp("Descr").ToString, "Old Descr: " & rstTemp("Descr").ToString, Descr, "New Descr: " & Descr, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                         End If
                         ' Assigned only after the three comparisons above. An empty Descr is
                         ' stored as DBNull, while the two flags are stored as given.
@@ -782,7 +782,7 @@ Partial Public Class bStatistics
                         ' Descr, and an empty Descr is stored as DBNull rather than as empty
                         ' text.
                         If rstTemp("Descr").ToString.Trim.ToUpper <> CStr("" & Descr).Trim.ToUpper Then
-                            objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Descr", rstTemp("Descr").ToString, "Old Descr: " & rstTemp("Descr").ToString, Descr, "New Descr: " & Descr, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                            objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Descr", rstTemp("Descr").ToString, "Old Descr: " & rstTemp("Descr").ToString, Descr, "New Descr: " & Descr, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                         End If
                         rstTemp("Descr") = IIf(Descr = "", DBNull.Value, Descr)
                     End If
@@ -833,14 +833,14 @@ Partial Public Class bStatistics
                         ' whatever the culture.
                         If PEnUS = 0 Then
                             If rstTemp("LangId").ToString.Trim.ToUpper <> CStr("" & sLanguage).Trim.ToUpper Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "LangId", rstTemp("LangId").ToString, "Old LangId: " & rstTemp("LangId").ToString, sLanguage, "New LangId: " & sLanguage, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "LangId", rstTemp("LangId").ToString, "Old LangId: " & rstTemp("LangId").ToString, sLanguage, "New LangId: " & sLanguage, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             ' An empty culture name is stored as DBNull rather than as empty
                             ' text.
                             rstTemp("LangId") = IIf(sLanguage = "", DBNull.Value, sLanguage)
                         Else
                             If rstTemp("LangId").ToString.Trim.ToUpper <> CStr("" & "en-US").Trim.ToUpper Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "LangId", rstTemp("LangId").ToString, "Old LangId: " & rstTemp("LangId").ToString, "en-US", "New LangId: en-US", 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "LangId", rstTemp("LangId").ToString, "Old LangId: " & rstTemp("LangId").ToString, "en-US", "New LangId: en-US", 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             ' A fixed "en-US" for any nonzero PEnUS. Its comparison above
                             ' ignores case, so a stored "EN-US" adds no entry.
@@ -855,28 +855,28 @@ Partial Public Class bStatistics
                     Select Case StatCode
                         Case iEnumClass.spStatictics.cSecurity
                             If Val(rstTemp("StockRequired").ToString) <> StockRequired Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "StockRequired", Val(rstTemp("StockRequired").ToString), "Old StockRequired: " & Val(rstTemp("StockRequired").ToString), StockRequired, "New StockRequired: " & StockRequired, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "StockRequired", Val(rstTemp("StockRequired").ToString), "Old StockRequired: " & Val(rstTemp("StockRequired").ToString), StockRequired, "New StockRequired: " & StockRequired, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("StockRequired") = StockRequired
                         Case iEnumClass.spStatictics.cKyc
                             If Val(rstTemp("BaseCode").ToString) <> BaseCode Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "BaseCode", Val(rstTemp("BaseCode").ToString), "Old BaseCode: " & Val(rstTemp("BaseCode").ToString), BaseCode, "New BaseCode: " & BaseCode, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "BaseCode", Val(rstTemp("BaseCode").ToString), "Old BaseCode: " & Val(rstTemp("BaseCode").ToString), BaseCode, "New BaseCode: " & BaseCode, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("BaseCode") = BaseCode
                             If Val(rstTemp("InsuranceReqd").ToString) <> InsuranceReqd Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "InsuranceReqd", Val(rstTemp("InsuranceReqd").ToString), "Old InsuranceReqd: " & Val(rstTemp("InsuranceReqd").ToString), InsuranceReqd, "New InsuranceReqd: " & InsuranceReqd, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "InsuranceReqd", Val(rstTemp("InsuranceReqd").ToString), "Old InsuranceReqd: " & Val(rstTemp("InsuranceReqd").ToString), InsuranceReqd, "New InsuranceReqd: " & InsuranceReqd, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("InsuranceReqd") = InsuranceReqd
                             If Val(rstTemp("DisplayCode").ToString) <> DisplayCode Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "DisplayCode", Val(rstTemp("DisplayCode").ToString), "Old DisplayCode: " & Val(rstTemp("DisplayCode").ToString), DisplayCode, "New DisplayCode: " & DisplayCode, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "DisplayCode", Val(rstTemp("DisplayCode").ToString), "Old DisplayCode: " & Val(rstTemp("DisplayCode").ToString), DisplayCode, "New DisplayCode: " & DisplayCode, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("DisplayCode") = DisplayCode
                             If Val(rstTemp("TODENTRYALLOWED").ToString) <> TODENTRYALLOWED Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "TODENTRYALLOWED", Val(rstTemp("TODENTRYALLOWED").ToString), "Old TODENTRYALLOWED: " & Val(rstTemp("TODENTRYALLOWED").ToString), TODENTRYALLOWED, "New TODENTRYALLOWED: " & TODENTRYALLOWED, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "TODENTRYALLOWED", Val(rstTemp("TODENTRYALLOWED").ToString), "Old TODENTRYALLOWED: " & Val(rstTemp("TODENTRYALLOWED").ToString), TODENTRYALLOWED, "New TODENTRYALLOWED: " & TODENTRYALLOWED, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("TODENTRYALLOWED") = TODENTRYALLOWED
                             If Val(rstTemp("InspectionReqd").ToString) <> InspectionReqd Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "InspectionReqd", Val(rstTemp("InspectionReqd").ToString), "Old InspectionReqd: " & Val(rstTemp("InspectionReqd").ToString), InspectionReqd, "New InspectionReqd: " & InspectionReqd, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "InspectionReqd", Val(rstTemp("InspectionReqd").ToString), "Old InspectionReqd: " & Val(rstTemp("InspectionReqd").ToString), InspectionReqd, "New InspectionReqd: " & InspectionReqd, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("InspectionReqd") = InspectionReqd
                             ' These security columns are written on every update with no
@@ -896,24 +896,24 @@ Partial Public Class bStatistics
                             rstTemp("SecVarianceApplyToStaff") = SecVarianceApplyToStaff
                         Case iEnumClass.spStatictics.cInterest
                             If Val(rstTemp("LowerAge").ToString) <> LowerAge Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "LowerAge", Val(rstTemp("LowerAge").ToString), "Old LowerAge: " & Val(rstTemp("LowerAge").ToString), LowerAge, "New LowerAge: " & LowerAge, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "LowerAge", Val(rstTemp("LowerAge").ToString), "Old LowerAge: " & Val(rstTemp("LowerAge").ToString), LowerAge, "New LowerAge: " & LowerAge, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("LowerAge") = LowerAge
                             If Val(rstTemp("HigherAge").ToString) <> HigherAge Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "HigherAge", Val(rstTemp("HigherAge").ToString), "Old HigherAge: " & Val(rstTemp("HigherAge").ToString), HigherAge, "New HigherAge: " & HigherAge, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "HigherAge", Val(rstTemp("HigherAge").ToString), "Old HigherAge: " & Val(rstTemp("HigherAge").ToString), HigherAge, "New HigherAge: " & HigherAge, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("HigherAge") = HigherAge
                             If Val(rstTemp("Joint").ToString) <> IsJoint Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Joint", Val(rstTemp("Joint").ToString), "Old IsJoint: " & Val(rstTemp("Joint").ToString), IsJoint, "New IsJoint: " & IsJoint, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Joint", Val(rstTemp("Joint").ToString), "Old IsJoint: " & Val(rstTemp("Joint").ToString), IsJoint, "New IsJoint: " & IsJoint, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("Joint") = IsJoint
                             If Val(rstTemp("Minor").ToString) <> IsMinor Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Minor", Val(rstTemp("Minor").ToString), "Old IsMinor: " & Val(rstTemp("Minor").ToString), IsMinor, "New IsMinor: " & IsMinor, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Minor", Val(rstTemp("Minor").ToString), "Old IsMinor: " & Val(rstTemp("Minor").ToString), IsMinor, "New IsMinor: " & IsMinor, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("Minor") = IsMinor
                         Case iEnumClass.spStatictics.Religion
                             If Val(rstTemp("ReligionCode").ToString) <> ReligionCode Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "ReligionCode", Val(rstTemp("ReligionCode").ToString), "Old ReligionCode: " & Val(rstTemp("ReligionCode").ToString), ReligionCode, "New ReligionCode: " & ReligionCode, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "ReligionCode", Val(rstTemp("ReligionCode").ToString), "Old ReligionCode: " & Val(rstTemp("ReligionCode").ToString), ReligionCode, "New ReligionCode: " & ReligionCode, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("ReligionCode") = ReligionCode
                         Case iEnumClass.spStatictics.cCustomerProfile
@@ -922,101 +922,101 @@ Partial Public Class bStatistics
                             ' its branches, so rstTemp("Applicable") is read even when it is
                             ' DBNull. Only the returned 0 is used in that case.
                             If Math.Abs(IIf(IsDBNull(rstTemp("Applicable")), 0, rstTemp("Applicable"))) <> Applicable Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Applicable", Val(rstTemp("Applicable").ToString), "Old Applicable: " & Val(rstTemp("Applicable").ToString), Applicable, "New Applicable: " & Applicable, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Applicable", Val(rstTemp("Applicable").ToString), "Old Applicable: " & Val(rstTemp("Applicable").ToString), Applicable, "New Applicable: " & Applicable, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("Applicable") = Applicable
                             ' This comparison has no Math.Abs, so a stored -1 against a new 1
                             ' counts as a change and adds an entry. A stored DBNull is taken
                             ' as 0.
                             If IIf(IsDBNull(rstTemp("Monthly")), 0, rstTemp("Monthly")) <> Monthly Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Monthly", Val(rstTemp("Monthly").ToString), "Old Monthly: " & Val(rstTemp("Monthly").ToString), Monthly, "New Monthly: " & Monthly, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Monthly", Val(rstTemp("Monthly").ToString), "Old Monthly: " & Val(rstTemp("Monthly").ToString), Monthly, "New Monthly: " & Monthly, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("Monthly") = Monthly
                             If IIf(IsDBNull(rstTemp("Quarterly")), 0, rstTemp("Quarterly")) <> Quarterly Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Quarterly", Val(rstTemp("Quarterly").ToString), "Old Quarterly: " & Val(rstTemp("Quarterly").ToString), Quarterly, "New Quarterly: " & Quarterly, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Quarterly", Val(rstTemp("Quarterly").ToString), "Old Quarterly: " & Val(rstTemp("Quarterly").ToString), Quarterly, "New Quarterly: " & Quarterly, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("Quarterly") = Quarterly
                             If IIf(IsDBNull(rstTemp("HalfYearly")), 0, rstTemp("HalfYearly")) <> HalfYearly Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "HalfYearly", Val(rstTemp("HalfYearly").ToString), "Old HalfYearly: " & Val(rstTemp("HalfYearly").ToString), HalfYearly, "New HalfYearly: " & HalfYearly, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "HalfYearly", Val(rstTemp("HalfYearly").ToString), "Old HalfYearly: " & Val(rstTemp("HalfYearly").ToString), HalfYearly, "New HalfYearly: " & HalfYearly, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("HalfYearly") = HalfYearly
                             If IIf(IsDBNull(rstTemp("Yearly")), 0, rstTemp("Yearly")) <> Yearly Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Yearly", Val(rstTemp("Yearly").ToString), "Old Yearly: " & Val(rstTemp("Yearly").ToString), Yearly, "New Yearly: " & Yearly, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Yearly", Val(rstTemp("Yearly").ToString), "Old Yearly: " & Val(rstTemp("Yearly").ToString), Yearly, "New Yearly: " & Yearly, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("Yearly") = Yearly
                             If IIf(IsDBNull(rstTemp("OnMaturity")), 0, rstTemp("OnMaturity")) <> OnMaturity Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "OnMaturity", Val(rstTemp("OnMaturity").ToString), "Old OnMaturity: " & Val(rstTemp("OnMaturity").ToString), OnMaturity, "New OnMaturity: " & OnMaturity, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "OnMaturity", Val(rstTemp("OnMaturity").ToString), "Old OnMaturity: " & Val(rstTemp("OnMaturity").ToString), OnMaturity, "New OnMaturity: " & OnMaturity, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("OnMaturity") = OnMaturity
                             If Math.Abs(IIf(IsDBNull(rstTemp("Staff")), 0, rstTemp("Staff"))) <> Staff Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Staff", Val(rstTemp("Staff").ToString), "Old Staff: " & Val(rstTemp("Staff").ToString), Staff, "New Staff: " & Staff, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Staff", Val(rstTemp("Staff").ToString), "Old Staff: " & Val(rstTemp("Staff").ToString), Staff, "New Staff: " & Staff, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("Staff") = Staff
                             If Math.Abs(IIf(IsDBNull(rstTemp("SeniorCitizen")), 0, rstTemp("SeniorCitizen"))) <> SeniorCitizen Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "SeniorCitizen", Val(rstTemp("SeniorCitizen").ToString), "Old SeniorCitizen: " & Val(rstTemp("SeniorCitizen").ToString), SeniorCitizen, "New SeniorCitizen: " & SeniorCitizen, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "SeniorCitizen", Val(rstTemp("SeniorCitizen").ToString), "Old SeniorCitizen: " & Val(rstTemp("SeniorCitizen").ToString), SeniorCitizen, "New SeniorCitizen: " & SeniorCitizen, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("SeniorCitizen") = SeniorCitizen
                             ' IntInd is written without a history entry in either branch.
                             rstTemp("IntInd") = IntInd
                         Case iEnumClass.spStatictics.Relation
                             If Val(rstTemp("RelationWithMinor").ToString) <> RelationWithMinor Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "RelationWithMinor", Val(rstTemp("RelationWithMinor").ToString), "Old RelationWithMinor: " & Val(rstTemp("RelationWithMinor").ToString), RelationWithMinor, "New RelationWithMinor: " & RelationWithMinor, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "RelationWithMinor", Val(rstTemp("RelationWithMinor").ToString), "Old RelationWithMinor: " & Val(rstTemp("RelationWithMinor").ToString), RelationWithMinor, "New RelationWithMinor: " & RelationWithMinor, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("RelationWithMinor") = RelationWithMinor
                             If Val(rstTemp("MultipleRelation").ToString) <> MultipleRelation Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "MultipleRelation", Val(rstTemp("MultipleRelation").ToString), "Old MultipleRelation: " & Val(rstTemp("MultipleRelation").ToString), MultipleRelation, "New MultipleRelation: " & MultipleRelation, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "MultipleRelation", Val(rstTemp("MultipleRelation").ToString), "Old MultipleRelation: " & Val(rstTemp("MultipleRelation").ToString), MultipleRelation, "New MultipleRelation: " & MultipleRelation, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("MultipleRelation") = MultipleRelation
                         Case iEnumClass.spStatictics.cProductCode
                             If Val(rstTemp("StartCode").ToString) <> StartCode Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "StartCode", Val(rstTemp("StartCode").ToString), "Old StartCode: " & Val(rstTemp("StartCode").ToString), StartCode, "New StartCode: " & StartCode, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "StartCode", Val(rstTemp("StartCode").ToString), "Old StartCode: " & Val(rstTemp("StartCode").ToString), StartCode, "New StartCode: " & StartCode, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("StartCode") = StartCode
                             If Val(rstTemp("EndCode").ToString) <> EndCode Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "EndCode", Val(rstTemp("EndCode").ToString), "Old EndCode: " & Val(rstTemp("EndCode").ToString), EndCode, "New EndCode: " & EndCode, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "EndCode", Val(rstTemp("EndCode").ToString), "Old EndCode: " & Val(rstTemp("EndCode").ToString), EndCode, "New EndCode: " & EndCode, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("EndCode") = EndCode
                             If Val(rstTemp("DisplayCode").ToString) <> DisplayCode Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "DisplayCode", Val(rstTemp("DisplayCode").ToString), "Old DisplayCode: " & Val(rstTemp("DisplayCode").ToString), DisplayCode, "New DisplayCode: " & DisplayCode, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "DisplayCode", Val(rstTemp("DisplayCode").ToString), "Old DisplayCode: " & Val(rstTemp("DisplayCode").ToString), DisplayCode, "New DisplayCode: " & DisplayCode, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("DisplayCode") = DisplayCode
                             If Val(rstTemp("MRTPCode").ToString) <> MRTPCode Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "MRTPCode", Val(rstTemp("MRTPCode").ToString), "Old MRTPCode: " & Val(rstTemp("MRTPCode").ToString), MRTPCode, "New MRTPCode: " & MRTPCode, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "MRTPCode", Val(rstTemp("MRTPCode").ToString), "Old MRTPCode: " & Val(rstTemp("MRTPCode").ToString), MRTPCode, "New MRTPCode: " & MRTPCode, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("MRTPCode") = MRTPCode
                             If Val(rstTemp("WeakerCodeReq").ToString) <> WeakerCodeReq Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "WeakerCodeReq", Val(rstTemp("WeakerCodeReq").ToString), "Old WeakerCodeReq: " & Val(rstTemp("WeakerCodeReq").ToString), WeakerCodeReq, "New WeakerCodeReq: " & WeakerCodeReq, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "WeakerCodeReq", Val(rstTemp("WeakerCodeReq").ToString), "Old WeakerCodeReq: " & Val(rstTemp("WeakerCodeReq").ToString), WeakerCodeReq, "New WeakerCodeReq: " & WeakerCodeReq, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("WeakerCodeReq") = WeakerCodeReq
                             If AllowHis Then
                                 If Val(rstTemp("RiskScore").ToString) <> RiskScore Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "RiskScore", Val(rstTemp("RiskScore").ToString), "Old RiskScore: " & Val(rstTemp("RiskScore").ToString), RiskScore, "New RiskScore: " & RiskScore, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "RiskScore", Val(rstTemp("RiskScore").ToString), "Old RiskScore: " & Val(rstTemp("RiskScore").ToString), RiskScore, "New RiskScore: " & RiskScore, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("RiskScore") = RiskScore
                             If AllowHis Then
                                 If Val(rstTemp("RiskType").ToString) <> RiskType Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "RiskType", Val(rstTemp("RiskType").ToString), "Old RiskType: " & Val(rstTemp("RiskType").ToString), RiskType, "New RiskType: " & RiskType, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "RiskType", Val(rstTemp("RiskType").ToString), "Old RiskType: " & Val(rstTemp("RiskType").ToString), RiskType, "New RiskType: " & RiskType, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("RiskType") = RiskType
                         Case iEnumClass.spStatictics.cOtherProductCode
                             If Val(rstTemp("StartCode").ToString) <> StartCode Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "StartCode", Val(rstTemp("StartCode").ToString), "Old StartCode: " & Val(rstTemp("StartCode").ToString), StartCode, "New StartCode: " & StartCode, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "StartCode", Val(rstTemp("StartCode").ToString), "Old StartCode: " & Val(rstTemp("StartCode").ToString), StartCode, "New StartCode: " & StartCode, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("StartCode") = StartCode
                             If Val(rstTemp("EndCode").ToString) <> EndCode Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "EndCode", Val(rstTemp("EndCode").ToString), "Old EndCode: " & Val(rstTemp("EndCode").ToString), EndCode, "New EndCode: " & EndCode, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "EndCode", Val(rstTemp("EndCode").ToString), "Old EndCode: " & Val(rstTemp("EndCode").ToString), EndCode, "New EndCode: " & EndCode, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("EndCode") = EndCode
                         Case iEnumClass.spStatictics.cClientType
                             If Val(rstTemp("ClientType").ToString) <> ClientType Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "ClientType", Val(rstTemp("ClientType").ToString), "Old ClientType: " & Val(rstTemp("ClientType").ToString), ClientType, "New ClientType: " & ClientType, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "ClientType", Val(rstTemp("ClientType").ToString), "Old ClientType: " & Val(rstTemp("ClientType").ToString), ClientType, "New ClientType: " & ClientType, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("ClientType") = ClientType
                         Case iEnumClass.spStatictics.cBullion
                             If Val(rstTemp("BullionType").ToString) <> BullionType Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "BullionType", Val(rstTemp("BullionType").ToString), "Old BullionType: " & Val(rstTemp("BullionType").ToString), BullionType, "New BullionType: " & BullionType, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "BullionType", Val(rstTemp("BullionType").ToString), "Old BullionType: " & Val(rstTemp("BullionType").ToString), BullionType, "New BullionType: " & BullionType, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("BullionType") = BullionType
                         Case iEnumClass.spStatictics.cNationality
@@ -1025,17 +1025,17 @@ Partial Public Class bStatistics
                                 ' the line below stores Nationality untrimmed. The logged
                                 ' value can therefore differ from the stored one by
                                 ' surrounding spaces.
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Nationality", rstTemp("Nationality").ToString.Trim, "Old Nationality: " & rstTemp("Nationality").ToString.Trim, CStr("" & Nationality).Trim, "New Nationality: " & CStr("" & Nationality).Trim, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Nationality", rstTemp("Nationality").ToString.Trim, "Old Nationality: " & rstTemp("Nationality").ToString.Trim, CStr("" & Nationality).Trim, "New Nationality: " & CStr("" & Nationality).Trim, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             ' Stored as given, without trimming.
                             rstTemp("Nationality") = Nationality
                             If rstTemp("NameLocal").ToString.Trim.ToUpper <> CStr("" & NameLocal).Trim.ToUpper Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "NameLocal", rstTemp("NameLocal").ToString.Trim, "Old NameLocal: " & rstTemp("NameLocal").ToString.Trim, CStr("" & NameLocal).Trim, "New NameLocal: " & CStr("" & NameLocal).Trim, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "NameLocal", rstTemp("NameLocal").ToString.Trim, "Old NameLocal: " & rstTemp("NameLocal").ToString.Trim, CStr("" & NameLocal).Trim, "New NameLocal: " & CStr("" & NameLocal).Trim, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             ' Stored as given, without trimming.
                             rstTemp("NameLocal") = NameLocal
                             If rstTemp("ShortCode").ToString.Trim.ToUpper <> CStr("" & ShortCode).Trim.ToUpper Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "ShortCode", rstTemp("ShortCode").ToString.Trim, "Old ShortCode: " & rstTemp("ShortCode").ToString.Trim, CStr("" & ShortCode).Trim, "New ShortCode: " & CStr("" & ShortCode).Trim, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "ShortCode", rstTemp("ShortCode").ToString.Trim, "Old ShortCode: " & rstTemp("ShortCode").ToString.Trim, CStr("" & ShortCode).Trim, "New ShortCode: " & CStr("" & ShortCode).Trim, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             ' Stored as given, without trimming.
                             rstTemp("ShortCode") = ShortCode
@@ -1046,36 +1046,36 @@ Partial Public Class bStatistics
                             ' that is not a number, CDbl throws, and the error is rethrown
                             ' through LANVOVEXError.
                             If Val(rstTemp("Limit").ToString) <> CDbl(Limit) Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Limit", Val(rstTemp("Limit").ToString), "Old Limit: " & Val(rstTemp("Limit").ToString), Limit, "New Limit: " & Limit, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Limit", Val(rstTemp("Limit").ToString), "Old Limit: " & Val(rstTemp("Limit").ToString), Limit, "New Limit: " & Limit, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("Limit") = Limit
                             ' Compared the same way as Limit: Val on the stored text against
                             ' CDbl of the property.
                             If Val(rstTemp("Rate").ToString) <> CDbl(Rate) Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Rate", Val(rstTemp("Rate").ToString), "Old Rate: " & Val(rstTemp("Rate").ToString), Rate, "New Rate: " & Rate, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Rate", Val(rstTemp("Rate").ToString), "Old Rate: " & Val(rstTemp("Rate").ToString), Rate, "New Rate: " & Rate, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("Rate") = Rate
                             If Val(rstTemp("Member").ToString) <> Member Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Member", Val(rstTemp("Member").ToString), "Old Member: " & Val(rstTemp("Member").ToString), Member, "New Member: " & Member, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Member", Val(rstTemp("Member").ToString), "Old Member: " & Val(rstTemp("Member").ToString), Member, "New Member: " & Member, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("Member") = Member
                             ' FormType is written without a history entry in either branch.
                             rstTemp("FormType") = FormType
                         Case iEnumClass.spStatictics.cCreditCardLimit
                             If Val(rstTemp("Indicator").ToString) <> Indicator Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Indicator", Val(rstTemp("Indicator").ToString), "Old Indicator: " & Val(rstTemp("Indicator").ToString), Indicator, "New Indicator: " & Indicator, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Indicator", Val(rstTemp("Indicator").ToString), "Old Indicator: " & Val(rstTemp("Indicator").ToString), Indicator, "New Indicator: " & Indicator, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("Indicator") = Indicator
                         Case iEnumClass.spStatictics.InsuranceCompanyMst
                             ' Compared numerically through Val. The history labels call it
                             ' InsuranceCompanyCode although the column is CompCode.
                             If Val(rstTemp("CompCode").ToString) <> InsuranceCompanyCode Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "CompCode", Val(rstTemp("CompCode").ToString), "Old InsuranceCompanyCode: " & Val(rstTemp("CompCode").ToString), InsuranceCompanyCode, "New InsuranceCompanyCode: " & InsuranceCompanyCode, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "CompCode", Val(rstTemp("CompCode").ToString), "Old InsuranceCompanyCode: " & Val(rstTemp("CompCode").ToString), InsuranceCompanyCode, "New InsuranceCompanyCode: " & InsuranceCompanyCode, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("CompCode") = InsuranceCompanyCode
                         Case iEnumClass.spStatictics.cCompanyShareholderAssociation
                             If rstTemp("PositionInCompany").ToString.Trim.ToUpper <> CStr("" & PositionInCompany).Trim.ToUpper Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "PositionInCompany", rstTemp("PositionInCompany").ToString.Trim, "Old PositionInCompany: " & rstTemp("PositionInCompany").ToString.Trim, CStr("" & PositionInCompany).Trim, "New PositionInCompany: " & CStr("" & PositionInCompany).Trim, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "PositionInCompany", rstTemp("PositionInCompany").ToString.Trim, "Old PositionInCompany: " & rstTemp("PositionInCompany").ToString.Trim, CStr("" & PositionInCompany).Trim, "New PositionInCompany: " & CStr("" & PositionInCompany).Trim, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("PositionInCompany") = PositionInCompany
                             If AllowHis Then
@@ -1083,7 +1083,7 @@ Partial Public Class bStatistics
                                 ' trimmed text. A stored "0012" against a new 12 therefore
                                 ' counts as equal.
                                 If Val(rstTemp("CustNo").ToString) <> CustNo Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "CustNo", rstTemp("CustNo").ToString.Trim, "Old CustNo: " & rstTemp("CustNo").ToString.Trim, CStr("" & CustNo).Trim, "New CustNo: " & CStr("" & CustNo).Trim, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "CustNo", rstTemp("CustNo").ToString.Trim, "Old CustNo: " & rstTemp("CustNo").ToString.Trim, CStr("" & CustNo).Trim, "New CustNo: " & CStr("" & CustNo).Trim, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("CustNo") = CustNo
@@ -1095,7 +1095,7 @@ Partial Public Class bStatistics
                             ' The entry names the column CityCode, while its old and new
                             ' labels say City.
                             If Val(rstTemp("CityCode").ToString) <> City Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "CityCode", Val(rstTemp("CityCode").ToString), "Old City: " & Val(rstTemp("CityCode").ToString), City, "New City: " & City, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "CityCode", Val(rstTemp("CityCode").ToString), "Old City: " & Val(rstTemp("CityCode").ToString), City, "New City: " & City, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("CityCode") = City
                         ' The charge key ChargesNo is not written on update, because it was
@@ -1103,11 +1103,11 @@ Partial Public Class bStatistics
                         ' Status change.
                         Case iEnumClass.spStatictics.cChargeType
                             If Val(rstTemp("PLACNo").ToString) <> PLACNo Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "PLACNo", Val(rstTemp("PLACNo").ToString), "Old PLACNo: " & Val(rstTemp("PLACNo").ToString), PLACNo, "New PLACNo: " & PLACNo, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "PLACNo", Val(rstTemp("PLACNo").ToString), "Old PLACNo: " & Val(rstTemp("PLACNo").ToString), PLACNo, "New PLACNo: " & PLACNo, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("PLAcNo") = PLACNo
                             If Val(rstTemp("Opr").ToString) <> Opr Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Opr", Val(rstTemp("Opr").ToString), "Old Opr: " & Val(rstTemp("Opr").ToString), Opr, "New Opr: " & Opr, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Opr", Val(rstTemp("Opr").ToString), "Old Opr: " & Val(rstTemp("Opr").ToString), Opr, "New Opr: " & Opr, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("Opr") = Opr
                             ' EntryTime gets an entry only when both sides are real dates. The
@@ -1118,12 +1118,12 @@ Partial Public Class bStatistics
                             ' the line after this block still writes EntryTime.
                             If (Not IsDBNull(rstTemp("EntryTime")) AndAlso IsDate(rstTemp("EntryTime"))) AndAlso rstTemp("EntryTime") <> CDate("00:00:00") AndAlso IsDate(EntryTime) And EntryTime <> CDate("00:00:00") AndAlso _
                                 EntryTime <> CDate("00:00:00") AndAlso CDate(rstTemp("EntryTime")) <> CDate(EntryTime) Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "EntryTime", rstTemp("EntryTime").ToString.Trim, "Old EntryTime: " & rstTemp("EntryTime").ToString.Trim, CStr("" & EntryTime).Trim, "New EntryTime: " & CStr("" & EntryTime).Trim, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "EntryTime", rstTemp("EntryTime").ToString.Trim, "Old EntryTime: " & rstTemp("EntryTime").ToString.Trim, CStr("" & EntryTime).Trim, "New EntryTime: " & CStr("" & EntryTime).Trim, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             ' Written in every case, including when no entry was added above.
                             rstTemp("EntryTime") = EntryTime
                             If Val(rstTemp("Status").ToString) <> Status Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Status", Val(rstTemp("Status").ToString), "Old Status: " & Val(rstTemp("Status").ToString), Status, "New Status: " & Status, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Status", Val(rstTemp("Status").ToString), "Old Status: " & Val(rstTemp("Status").ToString), Status, "New Status: " & Status, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("Status") = Status
                         ' GLAccountNo is shared by six tables. cHolidayMaintenance is not
@@ -1131,22 +1131,22 @@ Partial Public Class bStatistics
                         ' LangId.
                         Case iEnumClass.spStatictics.cHolidayMaintenance, iEnumClass.spStatictics.cGuaranteeType, iEnumClass.spStatictics.cIBCompanyTable, iEnumClass.spStatictics.cInstitution, iEnumClass.spStatictics.cPilgrims, iEnumClass.spStatictics.cTFCompanyTable
                             If Val(rstTemp("GLAccountNo").ToString) <> GLACNo Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "GLAccountNo", Val(rstTemp("GLAccountNo").ToString), "Old GLAccountNo: " & Val(rstTemp("GLAccountNo").ToString), GLACNo, "New GLAccountNo: " & GLACNo, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "GLAccountNo", Val(rstTemp("GLAccountNo").ToString), "Old GLAccountNo: " & Val(rstTemp("GLAccountNo").ToString), GLACNo, "New GLAccountNo: " & GLACNo, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("GLAccountNo") = GLACNo
                         Case iEnumClass.spStatictics.Occupation
                             If Val(rstTemp("OccupationCode").ToString) <> OccupationCode Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "OccupationCode", Val(rstTemp("OccupationCode").ToString), "Old OccupationCode: " & Val(rstTemp("OccupationCode").ToString), OccupationCode, "New OccupationCode: " & OccupationCode, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "OccupationCode", Val(rstTemp("OccupationCode").ToString), "Old OccupationCode: " & Val(rstTemp("OccupationCode").ToString), OccupationCode, "New OccupationCode: " & OccupationCode, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("OccupationCode") = OccupationCode
                             If AllowHis Then
                                 If Val(rstTemp("RiskScore").ToString) <> RiskScore Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "RiskScore", Val(rstTemp("RiskScore").ToString), "Old RiskScore: " & Val(rstTemp("RiskScore").ToString), RiskScore, "New RiskScore: " & RiskScore, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "RiskScore", Val(rstTemp("RiskScore").ToString), "Old RiskScore: " & Val(rstTemp("RiskScore").ToString), RiskScore, "New RiskScore: " & RiskScore, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                         Case iEnumClass.spStatictics.cGoodCode
                             If Val(rstTemp("ClassificationCode").ToString) <> ClassificationCode Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "ClassificationCode", Val(rstTemp("ClassificationCode").ToString), "Old ClassificationCode: " & Val(rstTemp("ClassificationCode").ToString), ClassificationCode, "New ClassificationCode: " & ClassificationCode, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "ClassificationCode", Val(rstTemp("ClassificationCode").ToString), "Old ClassificationCode: " & Val(rstTemp("ClassificationCode").ToString), ClassificationCode, "New ClassificationCode: " & ClassificationCode, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("ClassificationCode") = ClassificationCode
                             ' CatType is trimmed before being stored in constType. Calling
@@ -1155,40 +1155,40 @@ Partial Public Class bStatistics
                             rstTemp("constType") = CatType.Trim
                             If AllowHis Then
                                 If Val(rstTemp("RiskScore").ToString) <> RiskScore Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "RiskScore", Val(rstTemp("RiskScore").ToString), "Old RiskScore: " & Val(rstTemp("RiskScore").ToString), RiskScore, "New RiskScore: " & RiskScore, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "RiskScore", Val(rstTemp("RiskScore").ToString), "Old RiskScore: " & Val(rstTemp("RiskScore").ToString), RiskScore, "New RiskScore: " & RiskScore, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("RiskScore") = RiskScore
                             If AllowHis Then
                                 If Val(rstTemp("RiskType").ToString) <> RiskType Then
-                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "RiskType", Val(rstTemp("RiskType").ToString), "Old RiskType: " & Val(rstTemp("RiskType").ToString), RiskType, "New RiskType: " & RiskType, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                    objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "RiskType", Val(rstTemp("RiskType").ToString), "Old RiskType: " & Val(rstTemp("RiskType").ToString), RiskType, "New RiskType: " & RiskType, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                                 End If
                             End If
                             rstTemp("RiskType") = RiskType
                         Case iEnumClass.spStatictics.cCardData
                             If Val(rstTemp("CardLimitAmount").ToString) <> CDbl(CardLimitAmount) Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "CardLimitAmount", Val(rstTemp("CardLimitAmount").ToString), "Old CardLimitAmount: " & Val(rstTemp("CardLimitAmount").ToString), CardLimitAmount, "New CardLimitAmount: " & CardLimitAmount, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "CardLimitAmount", Val(rstTemp("CardLimitAmount").ToString), "Old CardLimitAmount: " & Val(rstTemp("CardLimitAmount").ToString), CardLimitAmount, "New CardLimitAmount: " & CardLimitAmount, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("CardLimitAmount") = CardLimitAmount
                             If Val(rstTemp("ExpiryMonths").ToString) <> ExpiryMonths Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "ExpiryMonths", Val(rstTemp("ExpiryMonths").ToString), "Old ExpiryMonths: " & Val(rstTemp("ExpiryMonths").ToString), ExpiryMonths, "New ExpiryMonths: " & ExpiryMonths, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "ExpiryMonths", Val(rstTemp("ExpiryMonths").ToString), "Old ExpiryMonths: " & Val(rstTemp("ExpiryMonths").ToString), ExpiryMonths, "New ExpiryMonths: " & ExpiryMonths, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("ExpiryMonths") = ExpiryMonths
                             If Val(rstTemp("SwitchCode").ToString) <> SwitchCode Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "SwitchCode", Val(rstTemp("SwitchCode").ToString), "Old SwitchCode: " & Val(rstTemp("SwitchCode").ToString), SwitchCode, "New SwitchCode: " & SwitchCode, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "SwitchCode", Val(rstTemp("SwitchCode").ToString), "Old SwitchCode: " & Val(rstTemp("SwitchCode").ToString), SwitchCode, "New SwitchCode: " & SwitchCode, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("SwitchCode") = SwitchCode
                             If Val(rstTemp("LimitCount").ToString) <> LimitCount Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "LimitCount", Val(rstTemp("LimitCount").ToString), "Old LimitCount: " & Val(rstTemp("LimitCount").ToString), LimitCount, "New LimitCount: " & LimitCount, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "LimitCount", Val(rstTemp("LimitCount").ToString), "Old LimitCount: " & Val(rstTemp("LimitCount").ToString), LimitCount, "New LimitCount: " & LimitCount, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("LimitCount") = LimitCount
                             If Val(rstTemp("Active").ToString) <> Active Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Active", Val(rstTemp("Active").ToString), "Old Active: " & Val(rstTemp("Active").ToString), Active, "New Active: " & Active, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Active", Val(rstTemp("Active").ToString), "Old Active: " & Val(rstTemp("Active").ToString), Active, "New Active: " & Active, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("Active") = Active
                         Case iEnumClass.spStatictics.cCustType
                             If Val(rstTemp("CustomerType").ToString) <> CustomerType Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "CustomerType", Val(rstTemp("CustomerType").ToString), "Old CustomerType: " & Val(rstTemp("CustomerType").ToString), CustomerType, "New CustomerType: " & CustomerType, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "CustomerType", Val(rstTemp("CustomerType").ToString), "Old CustomerType: " & Val(rstTemp("CustomerType").ToString), CustomerType, "New CustomerType: " & CustomerType, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("CustomerType") = CustomerType
                             ' CatType is trimmed before storing, and it is not compared or
@@ -1198,7 +1198,7 @@ Partial Public Class bStatistics
                         ' shares Description above but gets no Type.
                         Case iEnumClass.spStatictics.cEventsTable
                             If Val(rstTemp("Type").ToString) <> Type Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Type", Val(rstTemp("Type").ToString), "Old Type : " & Val(rstTemp("Type").ToString), Type, "New Type : " & Type, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "Type", Val(rstTemp("Type").ToString), "Old Type : " & Val(rstTemp("Type").ToString), Type, "New Type : " & Type, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                             rstTemp("Type") = Type
                     End Select
@@ -1207,13 +1207,13 @@ Partial Public Class bStatistics
                     If StatCode = iEnumClass.spStatictics.cSector Or StatCode = iEnumClass.spStatictics.cIndustryType Then
                         If AllowHis Then
                             If Val(rstTemp("RiskScore").ToString) <> RiskScore Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "RiskScore", Val(rstTemp("RiskScore").ToString), "Old RiskScore: " & Val(rstTemp("RiskScore").ToString), RiskScore, "New RiskScore: " & RiskScore, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "RiskScore", Val(rstTemp("RiskScore").ToString), "Old RiskScore: " & Val(rstTemp("RiskScore").ToString), RiskScore, "New RiskScore: " & RiskScore, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                         End If
                         rstTemp("RiskScore") = RiskScore
                         If AllowHis Then
                             If Val(rstTemp("RiskType").ToString) <> RiskType Then
-                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "RiskType", Val(rstTemp("RiskType").ToString), "Old RiskType: " & Val(rstTemp("RiskType").ToString), RiskType, "New RiskType: " & RiskType, 0, 0, dWorkingDate, [Operator], [Operator], 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
+                                objHist.AddChanges(9999, iBatchID, rstTemp.Table.TableName, "RiskType", Val(rstTemp("RiskType").ToString), "Old RiskType: " & Val(rstTemp("RiskType").ToString), RiskType, "New RiskType: " & RiskType, 0, 0, dWorkingDate, Operator_Renamed, Operator_Renamed, 1, NodeId, DBNull.Value, iFirstCode, iSecondCode)
                             End If
                         End If
                         rstTemp("RiskType") = RiskType

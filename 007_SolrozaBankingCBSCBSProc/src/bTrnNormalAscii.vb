@@ -718,7 +718,7 @@ Public Class bTrnNormalAscii
                                     ' For bank nature 10 a CFA entry is written instead of the
                                     ' advance interest vouchers. In that case the loan and advance
                                     ' branch below does not run.
-                                    If basConst.GetBankNature() = 10 Then
+                                    If getBankNature() = 10 Then
                                         'Create the CFA Transaction 
                                         CreateCFATransaction(dblAcNo, objDailyTrn)
                                     Else

@@ -120,7 +120,7 @@ Partial Public Class uDailyTransactions
                         ' city's nodal branch.
                         If glAcno.InwardClgReturnGLAc > 0 Then
                             gfClgAcno = glAcno.InwardClgReturnGLAc
-                        ElseIf basConst.GetBankNature = EnumClass.CBSBankTypeEnum.HO Then
+                        ElseIf getBankNature = EnumClass.CBSBankTypeEnum.HO Then
                             If glAcno.NodalBranchCode = pBranchId Then
                                 gfClgAcno = glAcno.IndBrClgGLAcForServBr
                             Else

@@ -301,7 +301,7 @@ Partial Public Class uDailyTransactions
                         ' for branch 34 gives "A/c No: 12340567890 Rent Trn Taken Br:12 Trn To
                         ' Br:34".
                         mvarParticulars = "A/c No: " & dblInterODAcNo & " " & mvarParticulars & " Trn Taken Br:" & lngInterODBranchCode & " Trn To Br:" & lngInterODAcType
-                        If basConst.GetBankNature() = 12 Then
+                        If getBankNature() = 12 Then
                             ' This applies when bank nature is 12 and the two branch codes lie
                             ' on opposite sides of 5000. The narration is then rebuilt as an
                             ' imprest line from the trimmed original particulars, and the "A/c
@@ -495,7 +495,7 @@ Partial Public Class uDailyTransactions
                     ' than 1038, and either an authorised insert or a coin-passing update.
                     ' Parameters are read by account currency with base type 0. The original
                     ' account is assessed, not a generated contra.
-                    If lngVchType <> 1038 AndAlso (basConst.GetBankNature() = 19 Or basConst.GetBankNature() = 15) AndAlso ((UpdateMode = DataUpdateEnum.Insert And mvarAuthorised = 1) Or (UpdateMode = DataUpdateEnum.Update And TrnProcessType = TransProcessEnum.CoinTran)) Then
+                    If lngVchType <> 1038 AndAlso (getBankNature() = 19 Or getBankNature() = 15) AndAlso ((UpdateMode = DataUpdateEnum.Insert And mvarAuthorised = 1) Or (UpdateMode = DataUpdateEnum.Update And TrnProcessType = TransProcessEnum.CoinTran)) Then
 
                         Dim objRiskPara As New bRiskCategoryParameters
                         Dim objAccount As dAccountMaster

@@ -415,7 +415,7 @@ NextSrl2:
                     End If
                 End If
             End If
-            BankNature = basConst.GetBankNature
+            BankNature = getBankNature
 
 
             'Check for Inspection for all the accounts of a customer

@@ -366,10 +366,10 @@ Partial Public Class uDailyTransactions
     Public Sub New()
         MyBase.New()
         Class_Initialize_Renamed()
-        ' The bank nature is read once per instance. If the setting behind basConst.GetBankNature
+        ' The bank nature is read once per instance. If the setting behind getBankNature
         ' changes later, an existing object keeps the old value until a new one is constructed.
         ' CType does not check that the returned number is a defined member of BankNatureEnum.
-        _BankNature = CType(basConst.GetBankNature(), Enums.EnumClass.BankNatureEnum)
+        _BankNature = CType(getBankNature(), Enums.EnumClass.BankNatureEnum)
     End Sub
 
     ''' <summary>
