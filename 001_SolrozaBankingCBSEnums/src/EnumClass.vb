@@ -1593,6 +1593,8 @@ Public Class EnumClass
         TransferTrn
         ValidTrn
         TransferFromCashier
+        AccountDebited
+        AccountCredited
     End Enum
 
     Public Enum UserDeptWiseAutho
@@ -7065,6 +7067,8 @@ Public Class EnumClass
     Public Enum UserDeptWiseAuth
         EnableDeptWiseAuth = 1
     ' Report numbers and options named by the 008 report classes (issue 11).
+    End Enum
+
     Public Enum EnumTrnScroll
         Transfer
         BranchWise
@@ -7080,25 +7084,7 @@ Public Class EnumClass
         ISOResponsed
     End Enum
 
-    Public Enum eAccountType
-        SBAccounts
-        FDAccounts
-        RecurringAccount
-        DepositLoans
-        DepositsScheme
-        ID_LOAN_ACCOUNT
-        ID_CC_ACCOUNT
-        eLocker
-        eGLPL
-        eDeposits
-        eLoans
-        eCurrentAndSavings
-        ePayorder
-        Saving
-        ACCOUNT_TYPE_CASHCREDIT
-        ACCOUNT_TYPE_LOANS
-    ' Enums that 007 files name without the EnumClass prefix (through Imports ...EnumClass); members as
-    ' the callers use them (issue 14).
+
     Public Enum EnIbcStatus
         IBCModified
         IBCBookSupAuth
@@ -7275,10 +7261,6 @@ Public Class EnumClass
         ForDelete
     End Enum
 
-    Public Enum TranType
-        AccountDebited
-        AccountCredited
-    End Enum
 
     Public Enum OCCOBCBaseType
         OCCOBCBaseType_SightBills
@@ -7411,12 +7393,6 @@ Public Class EnumClass
         Closed
     End Enum
 
-    Public Enum eAccountType
-        Deposit
-        Loan
-        Cash
-        TermDeposit
-    End Enum
 
     Public Enum eBaseTypes
         BT_CURACC
