@@ -6,7 +6,6 @@ Imports iCBSData
 Imports Solroza.Banking.CBS.Enums.EnumClass
 
 Imports System.Transactions
-Imports Solroza.Banking.CBS.Enums.EnumClass
 
 
 Partial Public Class bCustomer

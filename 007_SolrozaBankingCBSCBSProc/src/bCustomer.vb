@@ -7,6 +7,498 @@ Imports Functions
 Partial Public Class bCustomer
     Inherits BusinessCommon
 
+#Region "Fields and properties"
+    Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bCustomer"
+    Private rsMain As DataTable
+    Public ErrorStr As String = ""
+    Public Property Authorised As Short
+    Public Property Status As Short
+    Public Property Web As String
+    ''' <summary>Set by a credit-line caller before IsValidCustomer, which then also checks the customer's credit line.</summary>
+    Public ToCheckForNewCreditLine As Boolean
+    Private mvarAnnualIncome As Decimal
+    Private mvarBussinessRegNo As String
+    Private mvarBussinessRegType As Short
+    Private mvarCAMSCustNo As Integer
+    Private mvarCellNo1 As Decimal
+    Private mvarCellNo2 As Decimal
+    Private mvarChairmanAdd1 As String
+    Private mvarChairmanAdd2 As String
+    Private mvarChairmanAdd3 As String
+    Private mvarChairmanCity As String
+    Private mvarChairmanFromDate As Object
+    Private mvarChairmanName As String
+    Private mvarChairmanPin As Short
+    Private mvarChairmanToDate As Object
+    Private mvarChealth As Short
+    Private mvarCitizenId As String
+    Private mvarCOPMode As Short
+    Private mvarCustAge As Short
+    Private mvarCustomerNameType As Short
+    Private mvarCustStatus As Short
+    Private mvarDateOfRegistration As Object
+    Private mvarElectroCard As String
+    Private mvarEmpStaffCategory As Short
+    Private mvarExciseTaxRegistration As String
+    Private mvarExpImpCode As String
+    Private mvarExRBICode As String
+    Private mvarFatherName As String
+    Private mvarFirmBranch As String
+    Private mvarGrandFather As String
+    Private mvarHighNetWrt As Short
+    Private mvarImRBICode As String
+    Private mvarInOperativeDate As Object
+    Private mvarIsBlackList As Short
+    Private mvarIsInoperative As Short
+    Private mvarLastAcCloseDate As Object
+    Private mvarLegalStatus As Short
+    Private mvarMajharaCode As Integer
+    Private mvarManageBy As Short
+    Private mvarMarital As Integer
+    Private mvarMemorandumArticles As Integer
+    Private mvarMotherMaidenName As String
+    Private mvarNature As Short
+    Private mvarNPAProjectedCode As Short
+    Private mvarNRIType As Short
+    Private mvarPeriod As Short
+    Private mvarPlaceIncorporated As String
+    Private mvarPlaceRegistration As String
+    Private mvarPrefIBUserID As String
+    Private mvarProvider1 As Short
+    Private mvarProvider2 As Short
+    Private mvarPurpose As Short
+    Private mvarRelationMinor As Integer
+    Private mvarRiskScore As Short
+    Private mVarSBTaxRatePattern As Integer
+    Private mvarSecretaryAdd1 As String
+    Private mvarSecretaryAdd2 As String
+    Private mvarSecretaryAdd3 As String
+    Private mvarSecretaryCity As String
+    Private mvarSecretaryFromDate As Object
+    Private mvarSecretaryName As String
+    Private mvarSecretaryPin As Short
+    Private mvarSecretaryToDate As Object
+    Private mvarSector As Short
+    Private mvarSeniorCitizen As Short
+    Private mvarSeniorCitizenMarkDate As Object
+    Private mvarSTaxRegistration As String
+    Private mvarTerm As Short
+    Private mvarTransEmailID As String
+    Private mvarVisaCountry As String
+    Private mvarVisaExpiryDate As Object
+    Private mvarVisaIsuueDate As Object
+    Private mvarVisaNo As String
+    Private mvarVisaType As String
+    Private mvarNRI As Short
+    Public Property AadharNumber As Short
+    Public Property AnniversaryDate As Object
+    Public Property AnnualIncomeCurrency As String
+    Public Property ATMAllowed As Short
+    Public Property ATMPassword As String
+    Public Property AuthorityToOperate As Short
+    Public Property BirthDate As Object
+    Public Property BranchCode As Short
+    Public Property BSRCode As String
+    Public Property BussinessRegNo() As String
+        Get
+            Return mvarBussinessRegNo
+        End Get
+        Set(ByVal value As String)
+            mvarBussinessRegNo = value
+        End Set
+    End Property
+    Public Property BussinessRegType() As Short
+        Get
+            Return mvarBussinessRegType
+        End Get
+        Set(ByVal value As Short)
+            mvarBussinessRegType = value
+        End Set
+    End Property
+    Public Property CapAdqCode As Short
+    Public Property Caste As Short
+    Public Property Category As Short
+    Public Property CellNo1() As Decimal
+        Get
+            Return mvarCellNo1
+        End Get
+        Set(ByVal value As Decimal)
+            mvarCellNo1 = value
+        End Set
+    End Property
+    Public Property CellPhone As String
+    Public Property CellProvider1() As Short
+        Get
+            Return mvarProvider1
+        End Get
+        Set(ByVal value As Short)
+            mvarProvider1 = value
+        End Set
+    End Property
+    Public Property Classification As Short
+    Public Property Code As Integer
+    Public Property CommunicationLanguage As Short
+    Public Property Constitution As Short
+    Public Property ContactAddress1 As String
+    Public Property ContactAddress2 As String
+    Public Property ContactAddress3 As String
+    Public Property ContactCity As String
+    Public Property ContactPerson As String
+    Public Property ContactPhoneNo As String
+    Public Property ContactPin As String
+    Public Property CorrCityCode As Short
+    Public Property CorrectionOpr As Integer
+    Public Property CorrectionSpr As Integer
+    Public Property CorrEmail As String
+    Public Property Country As Short
+    Public Property CreditCardAllowed As Short
+    Public Property CreditCardExpiryDate As Object
+    Public Property CreditCardIssueBy As String
+    Public Property CreditCardType As Short
+    Public Property CreditGrade As Short
+    Public Property CustAge() As Integer
+        Get
+            Return mvarCustAge
+        End Get
+        Set(ByVal value As Integer)
+            mvarCustAge = value
+        End Set
+    End Property
+    Public Property CustExpireDate As Object
+    Public Property CustIssueDate As Object
+    Public Property CustIssuePlace As String
+    Public Property CustomerBaseType As Short
+    Public Property CustomerRemarks As String
+    Public Property CustomerType As Short
+    Public Property Death As Short
+    Public Property DeathCertRcd As Short
+    Public Property DeathDate As Object
+    Public Property DeathInstrOpr As Short
+    Public Property DeathRemarks As String
+    Public Property Designation As String
+    Public Property EBankAllowed As Short
+    Public Property EBankPassword As String
+    Public Property EmailAllowed As Short
+    Public Property EmailID As String
+    Public Property EmpID As String
+    Public Property EmpStaffCategory() As Short
+        Get
+            Return mvarEmpStaffCategory
+        End Get
+        Set(ByVal value As Short)
+            mvarEmpStaffCategory = value
+        End Set
+    End Property
+    Public Property EnqTerminalAllowed As Short
+    Public Property EnqTerminalPassword As String
+    Public Property FundedCapital As Decimal
+    Public Property GroupNo As Integer
+    Public Property GuardianCustNo As Integer
+    Public Property GuardianName As String
+    Public Property IdentityNo As String
+    Public Property InSolvent As Short
+    Public Property InsolventDate As Object
+    Public Property InsolventInstrOpr As Short
+    Public Property IntGracePrd As Short
+    Public Property IsBlackList() As Short
+        Get
+            Return mvarIsBlackList
+        End Get
+        Set(ByVal value As Short)
+            mvarIsBlackList = value
+        End Set
+    End Property
+    Public Property IsInoperative() As Short
+        Get
+            Return mvarIsInoperative
+        End Get
+        Set(ByVal value As Short)
+            mvarIsInoperative = value
+        End Set
+    End Property
+    Public Property IsMember As Short
+    Public Property IsMemberNominal As Short
+    Public Property IsNPA As Short
+    Public Property IsSuspicious As Short
+    Public Property ITCode As Short
+    Public Property Joint As Short
+    Public Property Landmark As String
+    Public Property LicenceNo As String
+    Public Property lifestyle As Short
+    Public Property Limit As Short
+    Public Property Location As Short
+    Public Property MemberNo As String
+    Public Property Membertype As String
+    Public Property Minor As Short
+    Public Property ModifyDate As Object
+    Public Property Name As String
+    Public Property NonFundedCapital As Decimal
+    Public Property NoofShares As Short
+    Public Property NPACode As Integer
+    Public Property NpaDate As Object
+    Public Property NPAProjectedCode() As Short
+        Get
+            Return mvarNPAProjectedCode
+        End Get
+        Set(ByVal value As Short)
+            mvarNPAProjectedCode = value
+        End Set
+    End Property
+    Public Property NPARevDate As Object
+    Public Property NRI() As Short
+        Get
+            Return mvarNRI
+        End Get
+        Set(ByVal value As Short)
+            mvarNRI = value
+        End Set
+    End Property
+    Public Property NRIType() As Short
+        Get
+            Return mvarNRIType
+        End Get
+        Set(ByVal value As Short)
+            mvarNRIType = value
+        End Set
+    End Property
+    Public Property Occupation As Short
+    Public Property OffCity As String
+    Public Property OffFax As String
+    Public Property Office As String
+    Public Property OfficeAddress1 As String
+    Public Property OfficeAddress2 As String
+    Public Property OfficeAddress3 As String
+    Public Property OfficeLandmark As String
+    Public Property OffPhone1 As String
+    Public Property OffPhone2 As String
+    Public Property OffPin As String
+    Public Property OpenDate As Object
+    Public Property OperatorID As Integer
+    Public Property PAN As String
+    Public Property PassportExpiryDate As Object
+    Public Property PassportIssueDate As Object
+    Public Property PassportIssuePlace As String
+    Public Property PassportNumber As String
+    Public Property PEP As Integer
+    Public Property PerLandmark As String
+    Public Property PrefIBUserID() As String
+        Get
+            Return mvarPrefIBUserID
+        End Get
+        Set(ByVal value As String)
+            mvarPrefIBUserID = value
+        End Set
+    End Property
+    Public Property RATAllowed As Short
+    Public Property RATPassword As String
+    Public Property ReferenceBy As Short
+    Public Property RegistrationAuthority As String
+    Public Property RegistrationDate As Object
+    Public Property RegistrationNo As String
+    Public Property Religion As Short
+    Public Property ReqdCapital As Decimal
+    Public Property ResAddress1 As String
+    Public Property ResAddress2 As String
+    Public Property ResAddress3 As String
+    Public Property ResCity As String
+    Public Property ResCityCode As Short
+    Public Property ResFax As String
+    Public Property ResPhone1 As String
+    Public Property ResPhone2 As String
+    Public Property ResPin As String
+    Public Property RiskCategory As Short
+    Public Property RiskScore() As Short
+        Get
+            Return mvarRiskScore
+        End Get
+        Set(ByVal value As Short)
+            mvarRiskScore = value
+        End Set
+    End Property
+    Public Property SeniorCitizen() As Short
+        Get
+            Return mvarSeniorCitizen
+        End Get
+        Set(ByVal value As Short)
+            mvarSeniorCitizen = value
+        End Set
+    End Property
+    Public Property Sex As String
+    Public Property ShareCapitalPattern As Short
+    Public Property ShortName As String
+    Public Property Staff As Short
+    Public Property StatementFrq As Short
+    Public Property StatementInd As Short
+    Public Property Supervisor As Integer
+    Public Property TDS As Short
+    Public Property TDSGroup As Short
+    Public Property TDSReason As String
+    Public Property TeleBankingAllowed As Short
+    Public Property TeleBankingPassword As String
+    Public Property TITLE As String
+    Public Property TotalValueOfShares As Decimal
+    Public Property TransEmailID() As String
+        Get
+            Return mvarTransEmailID
+        End Get
+        Set(ByVal value As String)
+            mvarTransEmailID = value
+        End Set
+    End Property
+    Public Property TurnOver As Decimal
+    Public Property TurnOverCurrency As String
+    Public Property TurnOverFreq As Short
+    Public Property VIP As Short
+    Public Property VisaExpiryDate() As Object
+        Get
+            Return mvarVisaExpiryDate
+        End Get
+        Set(ByVal value As Object)
+            mvarVisaExpiryDate = value
+        End Set
+    End Property
+    Public Property VisaIsuueDate() As Object
+        Get
+            Return mvarVisaIsuueDate
+        End Get
+        Set(ByVal value As Object)
+            mvarVisaIsuueDate = value
+        End Set
+    End Property
+    Public Property WAPAllowed As Short
+    Public Property WAPPassword As String
+#End Region
+
+#Region "Record functions"
+    ''' <summary>
+    ''' Loads customer pCustNo into the properties. False when no row is found.
+    ''' </summary>
+    Public Function GetRecord(ByVal pCustNo As Integer) As Boolean
+        Dim objData As New CBSData.dCustomer
+        Try
+            rsMain = objData.GetRecord(pCustNo)
+            If rsMain.Rows.Count > 0 Then
+                FillProperties()
+                GetRecord = True
+            End If
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
+        Finally
+            objData = Nothing
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Writes the properties back to the customer row loaded by GetRecord (Insert adds the row
+    ''' when none is loaded) and saves it through the data layer.
+    ''' </summary>
+    Public Function InsertUpdateRecord(ByVal UpdateMode As EnumClass.DataUpdateEnum) As Boolean
+        Dim objData As New CBSData.dCustomer
+        Try
+            If rsMain Is Nothing Then rsMain = objData.GetRecord(Code)
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert AndAlso rsMain.Rows.Count = 0 Then rsMain.Rows.Add(rsMain.NewRow())
+            FillRs()
+            InsertUpdateRecord = objData.InsertUpdateRecord(rsMain)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
+        Finally
+            objData = Nothing
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' A customer number is valid when the customer exists; the message goes to ErrorStr.
+    ''' </summary>
+    Public Function IsValidCustomer(ByVal pCustNo As Integer, ByVal pOption As Integer, ByVal pReserved As Object, ByVal pFlag1 As Boolean, ByVal pFlag2 As Boolean) As Boolean
+        Try
+            IsValidCustomer = GetRecord(pCustNo)
+            If Not IsValidCustomer Then ErrorStr = ErrorStr & "Invalid Customer Number : " & pCustNo & "|"
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "IsValidCustomer", gModuleName)
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Authorises customer pCustNo: Authorised and Supervisor are written to its row.
+    ''' False when the customer is not found.
+    ''' </summary>
+    Public Function Pass(ByVal pCustNo As Integer, ByVal AuthOption As AuthoIDEnum, ByVal pSupervisor As Integer, ByVal pAuthoNode As Integer, ByVal pDate As Object) As Boolean
+        Try
+            If GetRecord(pCustNo) Then
+                rsMain.Rows(0).Item("Authorised") = AuthorisedEnum.AUTHORISED
+                rsMain.Rows(0).Item("Supervisor") = pSupervisor
+                Pass = New CBSData.dCustomer().InsertUpdateRecord(rsMain)
+            End If
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "Pass", gModuleName)
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' pMarkInd 1 marks the customer insolvent with the InsolventDate set before the call;
+    ''' 2 clears the mark and the date.
+    ''' </summary>
+    Public Function MarkUnMarkInsolvent(ByVal pCustNo As Integer, ByVal pMarkInd As Short) As Boolean
+        Dim vDate As Object = InsolventDate
+        Try
+            If Not GetRecord(pCustNo) Then Return False
+            If pMarkInd = 1 Then
+                InSolvent = 1
+                InsolventDate = vDate
+            Else
+                InSolvent = 0
+                InsolventDate = DBNull.Value
+            End If
+            MarkUnMarkInsolvent = InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "MarkUnMarkInsolvent", gModuleName)
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' pMarkInd 1 marks the customer dead with the DeathDate set before the call; 2 clears the
+    ''' mark and the date.
+    ''' </summary>
+    Public Function MarkUnMarkDeath(ByVal pCustNo As Integer, ByVal pMarkInd As Short) As Boolean
+        Dim vDate As Object = DeathDate
+        Try
+            If Not GetRecord(pCustNo) Then Return False
+            If pMarkInd = 1 Then
+                Death = 1
+                DeathDate = vDate
+            Else
+                Death = 0
+                DeathDate = DBNull.Value
+            End If
+            MarkUnMarkDeath = InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "MarkUnMarkDeath", gModuleName)
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Stores pIsBlackListed (EnumClass.IsBlackListed) as the customer's black-list mark.
+    ''' </summary>
+    Public Function MarkBlackListed(ByVal pCustNo As Integer, ByVal pIsBlackListed As Short) As Boolean
+        Try
+            If Not GetRecord(pCustNo) Then Return False
+            mvarIsBlackList = pIsBlackListed
+            MarkBlackListed = InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "MarkBlackListed", gModuleName)
+        End Try
+    End Function
+
+    Public Function GetCustNoAndBaseType(ByVal pAcNo As Int64, ByRef pCustNo As Int64, ByRef pCustBaseType As Short) As Boolean
+        Return New CBSData.dCustomer().GetCustNoAndBaseType(pAcNo, pCustNo, pCustBaseType)
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        rsMain = Nothing
+    End Sub
+#End Region
+
+
 #Region "Custome Functions"
     ''' <summary>
     ''' Loads the customer from the first row of rsMain only, and any further rows are ignored.
