@@ -11,6 +11,177 @@ Partial Public Class bAccountType
     Inherits BusinessCommon
     Implements IDisposable
 
+#Region "Record fields and properties"
+    Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bAccountType"
+    Private rsMain As DataTable
+    Public Property AccountClosingChargesAccount As Double
+    Public Property AccountName As String
+    Public Property AcountClosingPeriod As Short
+    Public Property AgainstClgInterestAccount As Double
+    Public Property AlphaCode As String
+    Public Property AutoOpeningFromFDToOD As Integer
+    Public Property AutoPaymentofLien As Short
+    Public Property AutoTransferFromRDToFd As Integer
+    Public Property AutoTransferFromSBToFD As Integer
+    Public Property BaseType As Short
+    Public Property CalculateMaturityAmount As Short
+    Public Property CalculateTDS As Short
+    Public Property ChangeComputerValue As Short
+    Public Property ChangeDepositPeriod As Short
+    Public Property ChangeInterestDetail As Short
+    Public Property ChargeReceivedAccount As Double
+    Public Property ChargesCalculationAtAcClosing As Short
+    Public Property ChequeIssuedChargesAccount As Double
+    Public Property Code As Short
+    Public Property ContraGLAccount As Double
+    Public Property ConversionAllows As Short
+    Public Property CummulativeNoncummulative As Short
+    Public Property DepositPeriodUnit As String
+    Public Property DormentPeriod As Integer
+    Public Property EndingDate As Object
+    Public Property ExtensionAllows As Short
+    Public Property FDwithdrawalAfterThisMonth1 As Short
+    Public Property FDwithdrawalAfterThisMonth2 As Short
+    Public Property FDWithdrawalAfterThisMonth3 As Short
+    Public Property FDwithdrawalAfterThisMonth4 As Short
+    Public Property FDWithdrawalAfterThisMonth5 As Short
+    Public Property GLAccountNumber As Double
+    Public Property InoperativePeriod As Short
+    Public Property InstallmentChangePeriod1 As Short
+    Public Property InstallmentChangePeriod2 As Short
+    Public Property InstallmentChangePeriod3 As Short
+    Public Property InstallmentChangePeriod4 As Short
+    Public Property InstallmentChangePeriod5 As Short
+    Public Property InstallmentIncreaseDescrese As Short
+    Public Property InStepOfPeriod As Integer
+    Public Property InterestApplicationProvision As Short
+    Public Property InterestPaidAccount As Double
+    Public Property InterestPayableAccount As Double
+    Public Property InterestReceivedAccount As Double
+    Public Property InterestRest As Short
+    Public Property InterestTypeCumNcm As Short
+    Public Property IntProvisionRateOldNew As Short
+    Public Property IsFloatingFD As Byte
+    Public Property LateInstallmentCutOffDays As Short
+    Public Property LateInstallmentPenalPattern As Short
+    Public Property MaturityAmountRoundOff As Decimal
+    Public Property MaturityDaysAfterLastInstallment As Short
+    Public Property MaxAmountForInterest As Decimal
+    Public Property MaximumAmount As Decimal
+    Public Property MaximumPeriod As Integer
+    Public Property MaxInstallmentForInterest As Short
+    Public Property MaxOfInstallmentWithdrawal As Short
+    Public Property MaxWithdrawalAmount1 As Decimal
+    Public Property MaxWithdrawalAmount2 As Decimal
+    Public Property MaxWithdrawalAmount3 As Decimal
+    Public Property MaxWithdrawalAmount4 As Decimal
+    Public Property MaxWithdrawalAmount5 As Decimal
+    Public Property MaxWithdrawalInstallment1 As Short
+    Public Property MaxWithdrawalInstallment2 As Short
+    Public Property MaxWithdrawalInstallment3 As Short
+    Public Property MaxWithdrawalInstallment4 As Short
+    Public Property MaxWithdrawalInstallment5 As Short
+    Public Property MinDaysAfterRenewal As Integer
+    Public Property MinDaysPrematuredWithdrawl As Integer
+    Public Property MinimumAmount As Decimal
+    Public Property MinimumPeriod As Integer
+    Public Property MinOfInstallmentWithdrawal As Short
+    Public Property MultipleOfAmount As Decimal
+    Public Property MultipleOfInstallment As Short
+    Public Property NewAccountPeriod As Short
+    Public Property NoofAutomaticRenewal As Short
+    Public Property NoticeToBeSent As Short
+    Public Property OverdueDays As Short
+    Public Property OverdueGLAccount As Double
+    Public Property OverdueIntGLAccount As Double
+    Public Property OverdueIntGLProvision As Double
+    Public Property PenalInterestAccount As Double
+    Public Property ProvisionOfIntOnOverdue As Short
+    Public Property RDwithdrawalAfterThisMonth1 As Short
+    Public Property RDwithdrawalAfterThisMonth2 As Short
+    Public Property RDwithdrawalAfterThisMonth3 As Short
+    Public Property RDwithdrawalAfterThisMonth4 As Short
+    Public Property RDwithdrawalAfterThisMonth5 As Short
+    Public Property ReceiptAlphaCode As String
+    Public Property ReceiptGLAccountNo As Double
+    Public Property ReceiptIssue As Short
+    Public Property ReceiptPrinting As Short
+    Public Property RenewDepositAfterMaturity As Short
+    Public Property SchemeNature As String
+    Public Property StartingFromDate As Object
+    Public Property StatementChargeAccount As Double
+    Public Property StoppayChargesAccount As Double
+    Public Property TDSMaturityCalculation As Short
+    Public Property TDSPayableGLAccount As Double
+    Public Property ThanksLetterAckReq As Byte
+    Public Property TotalRenewalPeriodNotMoreThan As Short
+    Public Property TreatFDAfterRD As Short
+    Public Property TruncateMaturityPeriod As Short
+    Private mvarUnClaimedPeriod As Double
+    Public Property UnClaimedPeriod() As Double
+        Get
+            Return mvarUnClaimedPeriod
+        End Get
+        Set(ByVal value As Double)
+            mvarUnClaimedPeriod = value
+        End Set
+    End Property
+    Public Property WithdrawalWithInterest As Short
+    Public Property YearCompleteAmount As Decimal
+#End Region
+
+#Region "Record functions"
+    ''' <summary>
+    ''' Loads account type pCode in currency pCurrencyCode into the properties. False when no row
+    ''' is found.
+    ''' </summary>
+    Public Function GetRecord(ByVal pCode As Short, ByVal pCurrencyCode As String) As Boolean
+        Dim objData As New CBSData.dAccountType
+        Try
+            rsMain = objData.GetRecord(pCode, pCurrencyCode)
+            If rsMain.Rows.Count > 0 Then
+                FillProperties()
+                GetRecord = True
+            End If
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName)
+        Finally
+            objData = Nothing
+        End Try
+    End Function
+
+    Public Function GetBaseType(ByVal AcType As Short, Optional ByVal CurrencyCode As String = "") As Short
+        Return New CBSData.dAccountType().GetBaseType(AcType, CurrencyCode)
+    End Function
+
+    Public Function GetListByBaseType(ByVal intBaseType As BaseTypeEnum, Optional ByVal pBranchCode As Long = 0, _
+    Optional ByVal pAcType As Integer = 0, Optional ByVal pCurrencyCode As String = "", _
+    Optional ByVal pWithoutEMI As Boolean = False, Optional ByVal pForIslamic As Boolean = False, Optional ByVal mSchemeNAture As String = "") As DataTable
+        Return New CBSData.dAccountType().GetListByBaseType(intBaseType, pBranchCode, pAcType, pCurrencyCode, pWithoutEMI, pForIslamic, mSchemeNAture)
+    End Function
+
+    ''' <summary>
+    ''' The account type code of the daily-deposit scheme; "" when none is set up.
+    ''' </summary>
+    Public Function GetAcTypeForDailyDeposit() As String
+        Dim dt As DataTable = New CBSData.dAccountType().GetAcTypeForDailyDeposit()
+        If dt.Rows.Count > 0 Then Return CStr(dt.Rows(0)("Code"))
+        Return ""
+    End Function
+
+    ''' <summary>
+    ''' The account type part of account number pAcNo.
+    ''' </summary>
+    Public Function GetAcTypeForAcNo(ByVal pAcNo As Double) As Short
+        Return gAccountType(pAcNo)
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        rsMain = Nothing
+    End Sub
+#End Region
+
+
 
 #Region "Properties"
     ''' <summary>
