@@ -106,7 +106,7 @@ Partial Public Class bChargeCalc
                             Else
                                 lChgVoucher = "Cr PL for chg.type " & drMain.Item("ChargeDesc")
                             End If
-                            Call sSaveDailyTrn(lPLAmount, eTrnNature.Cr, lChgVoucher, vAmtPL, _
+                            Call sSaveDailyTrn(lPLAmount, EnumClass.TransactionNatureEnum.Credit, lChgVoucher, vAmtPL, _
                                             eTrnType.ChargeTrn, _
                                             vPLAcBrCode, vCrTrn, lTransCount, mScrollNo)
                         End If
@@ -150,14 +150,14 @@ Partial Public Class bChargeCalc
                             lDTAuto = 0
 
                             If sSaveDailyTrn(drMain.Item("FinalApplChg"), _
-                                      eTrnNature.Dr, lChgVoucher, drMain.Item("Acno"), _
+                                      EnumClass.TransactionNatureEnum.Debit, lChgVoucher, drMain.Item("Acno"), _
                                       eTrnType.ChargeTrn, _
                                       vPLAcBrCode, vCrTrn, lTransCount, mScrollNo, lDTAuto, mServiceTaxNote, mServiceTaxApplAmount) Then
                                 Call AddRecToIncomeLekage(1, vPLAcBrCode, ApplyDate, CInt(lDTAuto), CLng(Val(drMain.Item("AcNo") & "")), CLng(Val(drMain.Item("PLAcNo") & "")), enumTrnNature.DebitNature, lChgVoucher, drMain.Item("ChargesNo"), drMain.Item("PatternNo"), drMain.Item("SubPatternNo"), drMain.Item("FinalApplChg"), drMain.Item("FinalApplChg"), drMain.Item("FinalApplChg"), 0)
                                 If Not pGenerateSingleVoucherForPL Then
                                     If drMain.Item("PLAcNo") > 0 Then
                                         lChgVoucher = "Cr PL for chg.type " & drMain.Item("ChargeDesc") & " For A/c " & drMain.Item("ACNo")
-                                        If sSaveDailyTrn(drMain.Item("FinalApplChg"), eTrnNature.Cr, lChgVoucher, _
+                                        If sSaveDailyTrn(drMain.Item("FinalApplChg"), EnumClass.TransactionNatureEnum.Credit, lChgVoucher, _
                                         CDbl(drMain.Item("PLAcNo")), _
                                         eTrnType.ChargeTrn, _
                                         vPLAcBrCode, vCrTrn, lTransCount, mScrollNo) Then
@@ -199,14 +199,14 @@ Partial Public Class bChargeCalc
                             End If
 
                             If sSaveDailyTrn(drMain.Item("FinalApplChg"), _
-                                          eTrnNature.Dr, lChgVoucher, drMain.Item("Acno"), _
+                                          EnumClass.TransactionNatureEnum.Debit, lChgVoucher, drMain.Item("Acno"), _
                                           eTrnType.ChargeTrn, _
                                           vPLAcBrCode, vCrTrn, lTransCount, mScrollNo, lDTAuto, mServiceTaxNote, mServiceTaxApplAmount) Then
                                 Call AddRecToIncomeLekage(1, vPLAcBrCode, ApplyDate, CInt(lDTAuto), CLng(Val(drMain.Item("AcNo") & "")), CLng(Val(drMain.Item("PLAcNo") & "")), enumTrnNature.DebitNature, lChgVoucher, drMain.Item("ChargesNo"), drMain.Item("PatternNo"), drMain.Item("SubPatternNo"), lAmtSchd, drMain.Item("FinalApplChg"), lAmtSchd, 0)
                                 If Not pGenerateSingleVoucherForPL Then
                                     If drMain.Item("PLAcNo") > 0 Then
                                         lChgVoucher = "Cr PL for chg.type " & drMain.Item("ChargeDesc") & " For A/c " & drMain.Item("ACNo")
-                                        If sSaveDailyTrn(drMain.Item("FinalApplChg"), eTrnNature.Cr, lChgVoucher, _
+                                        If sSaveDailyTrn(drMain.Item("FinalApplChg"), EnumClass.TransactionNatureEnum.Credit, lChgVoucher, _
                                         CDbl(drMain.Item("PLAcNo")), _
                                         eTrnType.ChargeTrn, _
                                         vPLAcBrCode, vCrTrn, lTransCount, mScrollNo) Then
@@ -239,14 +239,14 @@ Partial Public Class bChargeCalc
                         drMain.Item("FinalApplChg") = lAmount
                     Else
                         If sSaveDailyTrn(drMain.Item("FinalApplChg"), _
-                                      eTrnNature.Dr, lChgVoucher, drMain.Item("Acno"), _
+                                      EnumClass.TransactionNatureEnum.Debit, lChgVoucher, drMain.Item("Acno"), _
                                       eTrnType.ChargeTrn, _
                                       vPLAcBrCode, vCrTrn, lTransCount, mScrollNo, lDTAuto, mServiceTaxNote, mServiceTaxApplAmount) Then
                             Call AddRecToIncomeLekage(1, vPLAcBrCode, ApplyDate, CInt(lDTAuto), CLng(Val(drMain.Item("AcNo") & "")), CLng(Val(drMain.Item("PLAcNo") & "")), enumTrnNature.DebitNature, lChgVoucher, drMain.Item("ChargesNo"), drMain.Item("PatternNo"), drMain.Item("SubPatternNo"), drMain.Item("FinalApplChg"), drMain.Item("FinalApplChg"), drMain.Item("FinalApplChg"), 0)
                             If Not pGenerateSingleVoucherForPL Then
                                 If drMain.Item("PLAcNo") > 0 Then
                                     lChgVoucher = "Cr PL for chg.type " & drMain.Item("ChargeDesc") & " For A/c " & drMain.Item("ACNo")
-                                    If sSaveDailyTrn(drMain.Item("FinalApplChg"), eTrnNature.Cr, lChgVoucher, CDbl(drMain.Item("PLAcNo")), eTrnType.ChargeTrn, vPLAcBrCode, vCrTrn, lTransCount, mScrollNo) Then
+                                    If sSaveDailyTrn(drMain.Item("FinalApplChg"), EnumClass.TransactionNatureEnum.Credit, lChgVoucher, CDbl(drMain.Item("PLAcNo")), eTrnType.ChargeTrn, vPLAcBrCode, vCrTrn, lTransCount, mScrollNo) Then
 
                                         'Update sp_charges_Applay_ac_with_zero_bal
                                         lOnholdAmountForZeroBalSpecialAc = lAcMast.GetClearBalance(drMain.Item("AcNo"))
@@ -276,7 +276,7 @@ Partial Public Class bChargeCalc
                     Else
                         lChgVoucher = "Cr PL for chg.type Min. Balance Calc Special "
                     End If
-                    Call sSaveDailyTrn(lPLAmount, eTrnNature.Cr, lChgVoucher, vAmtPL, _
+                    Call sSaveDailyTrn(lPLAmount, EnumClass.TransactionNatureEnum.Credit, lChgVoucher, vAmtPL, _
                                     eTrnType.ChargeTrn, _
                                     vPLAcBrCode, vCrTrn, lTransCount, mScrollNo)
                 End If

@@ -470,7 +470,7 @@ Public Class bChequeBookStockTrnBr
         Dim blnRetVal As Boolean
         Try
             objChqBkD = New dChequeBookStockTrnBr
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.enuInsertData Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord(0)
                 rsSch = rsMain.NewRow
@@ -626,14 +626,14 @@ Public Class bChequeBookStockTrnBr
                 ' The new inward record's AutoID is the reference for the service tax logs below
                 ' and the lgAuto later given to PassRejectForCustomerDespatch. The function
                 ' returns this insert's result; earlier assignments are overwritten.
-                MarkChequeBookForCustomer = .InsertUpdateRecord(DataUpdateEnum.enuInsertData)
+                MarkChequeBookForCustomer = .InsertUpdateRecord(DataUpdateEnum.Insert)
                 ' Tax logs are written only when the charge calculation left voucher info in these
                 ' fields.
                 If ServiceTaxVouchInfo <> "" Then
-                    ApplyServiceTaxLog(DataUpdateEnum.enuInsertData, mvarAcno, mvarBranchCode, vOpenDate, .AutoID, lngUserID, 0)
+                    ApplyServiceTaxLog(DataUpdateEnum.Insert, mvarAcno, mvarBranchCode, vOpenDate, .AutoID, lngUserID, 0)
                 End If
                 If ServiceTaxVouchInfoPostage <> "" Then
-                    ApplyServiceTaxLogPostage(DataUpdateEnum.enuInsertData, mvarAcno, mvarBranchCode, vOpenDate, .AutoID, lngUserID, 0)
+                    ApplyServiceTaxLogPostage(DataUpdateEnum.Insert, mvarAcno, mvarBranchCode, vOpenDate, .AutoID, lngUserID, 0)
                 End If
                 ''Update the Summarised postion for the books issued.
                 objChqBkSumm.UpdateSummarisedPosition(BranchCode, Pages, -lngNoOfBooks)
@@ -645,7 +645,7 @@ UpdateBranchLastChqNo:
                 objBranch = New bBranchMaster
                 objBranch.GetRecord(BranchCode)
                 objBranch.LastChqNo = objCustChq.StartNo + (objCustChq.Pages * objCustChq.NoofBooks) - 1
-                objBranch.InsertUpdateRecord(DataUpdateEnum.enuEditData)
+                objBranch.InsertUpdateRecord(DataUpdateEnum.Update)
             End If
             Exit Function
         Catch ex As Exception
@@ -740,7 +740,7 @@ UpdateBranchLastChqNo:
             End If
             ' Maker-checker: a supervisor cannot pass a request whose Operator equals iSpr. A null
             ' Operator skips this test, and a reject by the same user is allowed.
-            If intPassReject = TransactionPassRejectEnum.enuPass Then
+            If intPassReject = TransactionPassRejectEnum.Pass Then
                 If Not IsDBNull(rsCustChq.Rows(0)("Operator")) Then
                     If rsCustChq.Rows(0)("Operator") = iSpr Then
                         PassRejectForCustomerDespatch = False
@@ -770,7 +770,7 @@ UpdateBranchLastChqNo:
                 waivedAmount = IIf(IsDBNull(.Rows(0)("WaiveCharges")), 0, .Rows(0)("WaiveCharges"))
                 decPostageCharges = IIf(IsDBNull(.Rows(0)("PostageCharges")), 0, .Rows(0)("PostageCharges"))
                 strParticulars = IIf(IsDBNull(.Rows(0)("Particulars")), "", .Rows(0)("Particulars"))
-                If intPassReject = TransactionPassRejectEnum.enuReject Then
+                If intPassReject = TransactionPassRejectEnum.Reject Then
                     .Rows(0)("Status") = 9
                     ' Adds lngNoBooks back to the summary, offsetting the −lngNoOfBooks applied
                     ' when the books were marked for the customer.
@@ -779,7 +779,7 @@ UpdateBranchLastChqNo:
             End With
             shtNature = getBankNature
             ''Check the balance to provision for the charges.
-            If intPassReject = TransactionPassRejectEnum.enuPass _
+            If intPassReject = TransactionPassRejectEnum.Pass _
                 AndAlso decChargeAmt > 0 _
                 AndAlso (shtNature = BankNatureEnum.enICICI Or shtNature = BankNatureEnum.enUnionBankNepal) Then
                 ' The issue-charge balance check runs only on pass, only for a positive charge and
@@ -804,7 +804,7 @@ UpdateBranchLastChqNo:
                     .IssuedSupervisor = iSpr
                     .Authorised = 1
                     .Particulars = strParticulars
-                    blnRetVal = .InsertUpdateRecord(DataUpdateEnum.enuInsertData)
+                    blnRetVal = .InsertUpdateRecord(DataUpdateEnum.Insert)
 
                     If blnRetVal = False Then
                         ErrorStr += "Error Issuing Cheque Book|objBChqBk.ErrorStr"
@@ -832,7 +832,7 @@ UpdateBranchLastChqNo:
                 End If
                 objChqBkStBrD = New dChequeBookStockTrnHO
                 For Each rsIssue In rsBrIssue.Rows
-                    If intPassReject = TransactionPassRejectEnum.enuPass Then
+                    If intPassReject = TransactionPassRejectEnum.Pass Then
                         rsIssue("DispatchAuthorised") = 1
                         ' The stock row's IssueDate is the request's EntryDate, which is the
                         ' marking date. The cheque book record below uses the authorisation
@@ -865,7 +865,7 @@ UpdateBranchLastChqNo:
                             .Particulars = strParticulars
                             .ChequeType = IIf(IsDBNull(rsIssue("ChequeType")), 0, rsIssue("ChequeType"))
                             .ChequeValidity = IIf(IsDBNull(rsCustChq.Rows(0)("ChequeValidity")), 0, rsCustChq.Rows(0)("ChequeValidity"))
-                            blnRetVal = .InsertUpdateRecord(DataUpdateEnum.enuInsertData)
+                            blnRetVal = .InsertUpdateRecord(DataUpdateEnum.Insert)
                             If blnRetVal = False Then
                                 ErrorStr += "Error Issuing Cheque Book|objBChqBk.ErrorStr"
                             End If
@@ -891,7 +891,7 @@ UpdateBranchLastChqNo:
                 ' Branch rows are saved in one call, after every row has been changed.
                 blnRetVal = objChqBkStD.InsertUpdateRecord(rsBrIssue)
             End If
-            If intPassReject = TransactionPassRejectEnum.enuPass Then
+            If intPassReject = TransactionPassRejectEnum.Pass Then
                 objBankParameters = New bBankParameters
                 ' The minimum balance is updated unless the bank parameters load and
                 ' NotUpdMinBalOnChqIss is 1. If the parameters fail to load, it is still updated.
@@ -1002,7 +1002,7 @@ UpdateBranchLastChqNo:
                     .StartNo = StartPage
                     .NoofBooks = lngNoOfBooks
                     .Despatch = 1
-                    MarkReturnToHO = .InsertUpdateRecord(DataUpdateEnum.enuInsertData)
+                    MarkReturnToHO = .InsertUpdateRecord(DataUpdateEnum.Insert)
                 End With
             End If
             Exit Function
@@ -1457,7 +1457,7 @@ UpdateBranchLastChqNo:
                         .BranchCode = lgBranchId
                         .AcNo = lngPlAc  ''PL AC NO
                         .CurrencyCode = gAcCurrency(dblAcNo)
-                        .CrDr = TransactionNatureEnum.enuCredit ''Credit
+                        .CrDr = TransactionNatureEnum.Credit ''Credit
                         .Amount = crChgAmt
                         .TrnType = 15
                         .BranchCode = lgBranchId
@@ -1477,7 +1477,7 @@ UpdateBranchLastChqNo:
                         .Particulars = "Cheque Book Isssue Charges:Acno #" & dblAcNo
                         .VoucherType = VoucherTypesEnum.enuPL_ChargesVoucher
                         .VoucherTakenFrom = gACModuleCode 'iGL global const
-                        .InsertUpdateRecord(DataUpdateEnum.enuInsertData)
+                        .InsertUpdateRecord(DataUpdateEnum.Insert)
                         VoucherGenMsg = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0264"), .TrnAuto, crChgAmt) & "|"
                         ' TrnAuto is reset to 0 so the next InsertUpdateRecord writes a new debit
                         ' voucher instead of reusing the credit's id. Branch, currency, amount,
@@ -1485,10 +1485,10 @@ UpdateBranchLastChqNo:
                         ' the same amount.
                         .TrnAuto = 0
                         .AcNo = dblAcNo
-                        .CrDr = TransactionNatureEnum.enuDebit
+                        .CrDr = TransactionNatureEnum.Debit
                         .TrnProcessType = 5
                         .Particulars = "Cheque Book Issue Charges"
-                        .InsertUpdateRecord(DataUpdateEnum.enuInsertData)
+                        .InsertUpdateRecord(DataUpdateEnum.Insert)
                         ' The debit's batch number and scroll stay on this object so
                         ' GeneratePostageChargesVouchers can post its two vouchers under the same
                         ' batch and scroll. That is why it must run after this method, on the same
@@ -1526,7 +1526,7 @@ UpdateBranchLastChqNo:
                 .VoucherTakenFrom = gACModuleCode 'iGL global const
                 .ChequeDate = vWorkingDate
                 .ChequeNumber = 0
-                .CrDr = TransactionNatureEnum.enuDebit
+                .CrDr = TransactionNatureEnum.Debit
                 .Particulars = "Cheque Charges"
                 .OperatorID = pOpr
                 .Supervisor = pOpr
@@ -1611,7 +1611,7 @@ UpdateBranchLastChqNo:
                 .OperatorID = pOpr
                 .Supervisor = pSpr
                 .TrnType = 15
-                .InsertUpdateRecord(DataUpdateEnum.enuInsertData)
+                .InsertUpdateRecord(DataUpdateEnum.Insert)
             End With
             objServiceTaxApplyLog = New dSTaxApplyLog
             objServiceTaxApplyLog.MarkDelStatusForPendingCharges(pBranchId, pTrnDate, pRefNo, pAcno)
@@ -1713,7 +1713,7 @@ UpdateBranchLastChqNo:
                     End If
                 End If
                 ' rsMain still holds the loaded row, so this edits it in place.
-                MarkUnMarkChequeBookDelete = InsertUpdateRecord(DataUpdateEnum.enuEditData)
+                MarkUnMarkChequeBookDelete = InsertUpdateRecord(DataUpdateEnum.Update)
             End If
         Catch ex As Exception
             Throw LANVOVEXError(ex, "MarkUnMarkChequeBookDelete", gModuleName)
@@ -1752,7 +1752,7 @@ UpdateBranchLastChqNo:
                     .OperatorID = lngUserID
                     .ReferStr = RemarksForLost
                     .CurrencyCode = CurrencyCode
-                    MarkLostAtBranchLevel = .InsertUpdateRecord(DataUpdateEnum.enuInsertData)
+                    MarkLostAtBranchLevel = .InsertUpdateRecord(DataUpdateEnum.Insert)
                 End With
             End If
             Exit Function
@@ -1785,11 +1785,11 @@ UpdateBranchLastChqNo:
             If rsLostTrn.Rows.Count <> 0 Then
                 rsLostTrn.Rows(0)("AuthoDate") = vOpenDate
                 rsLostTrn.Rows(0)("Authorised") = 1
-                If intPassReject = TransactionPassRejectEnum.enuReject Then
+                If intPassReject = TransactionPassRejectEnum.Reject Then
                     rsLostTrn.Rows(0)("Status") = 9
                 End If
                 blnRetVal = objLostTrn.InsertUpdateRecord(rsLostTrn)
-                If intPassReject = TransactionPassRejectEnum.enuReject Then
+                If intPassReject = TransactionPassRejectEnum.Reject Then
                     ' The rows are looked up from the entry's own columns, not from this object's
                     ' properties.
                     rsbrLost = objChqBkSD.GetListToMarkLostAtBranchLevel(rsLostTrn.Rows(0)("BranchCode"), rsLostTrn.Rows(0)("Pages"), rsLostTrn.Rows(0)("Series"), rsLostTrn.Rows(0)("StartNo"), rsLostTrn.Rows(0)("NoofBooks"), True, "")
@@ -1854,7 +1854,7 @@ UpdateBranchLastChqNo:
                 .Series = Series
                 .NoofBooks = lngNoOfBooks
                 .OperatorID = lngUserID
-                .InsertUpdateRecord(DataUpdateEnum.enuInsertData)
+                .InsertUpdateRecord(DataUpdateEnum.Insert)
             End With
             Exit Function
         Catch ex As Exception
@@ -1932,7 +1932,7 @@ UpdateBranchLastChqNo:
             PassRejectForLooseCheque = False
             If objLooseChqBkQueue.GetRecord(pAutoNo) Then
                 'Can't pass a cheque book entry created by the same user
-                If intPassRej = TransactionPassRejectEnum.enuPass Then
+                If intPassRej = TransactionPassRejectEnum.Pass Then
                     If objLooseChqBkQueue.OperatorID = pSpr Then
                         PassRejectForLooseCheque = False
                         ErrorStr = GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0244") & "|" ''Created By You
@@ -1940,7 +1940,7 @@ UpdateBranchLastChqNo:
                     End If
                 End If
 
-                If intPassRej = TransactionPassRejectEnum.enuReject Then
+                If intPassRej = TransactionPassRejectEnum.Reject Then
                     objChqBkStBrD = New dChequeBookStockTrnBr
                     objChqBkStHOD = New dChequeBookStockTrnHO
                     With objLooseChqBkQueue
@@ -1953,7 +1953,7 @@ UpdateBranchLastChqNo:
                     .Authorised = 1
                     .AuthoriseDate = FetchWorkingDate(.BranchCode)
                     .Supervisor = pSpr
-                    If intPassRej = TransactionPassRejectEnum.enuPass Then ''Add To cheque Book
+                    If intPassRej = TransactionPassRejectEnum.Pass Then ''Add To cheque Book
                         ' .Supervisor was set to pSpr just above, so IssueSupervisor receives
                         ' pSpr; keep that order. Book n starts at StartNo + (n − 1) × Pages: 101,
                         ' 126, 151 for Pages 25.
@@ -1969,11 +1969,11 @@ UpdateBranchLastChqNo:
                             ' PaidInd is a string of Pages zeros, one character per leaf; 25 pages
                             ' give 25 "0"s.
                             objLooseChqBk.PaidInd = New String("0"c, .Pages)
-                            objLooseChqBk.InsertUpdateRecord(DataUpdateEnum.enuInsertData)
+                            objLooseChqBk.InsertUpdateRecord(DataUpdateEnum.Insert)
                         Next
                     End If
                 End With
-                PassRejectForLooseCheque = objLooseChqBkQueue.InsertUpdateRecord(DataUpdateEnum.enuEditData)
+                PassRejectForLooseCheque = objLooseChqBkQueue.InsertUpdateRecord(DataUpdateEnum.Update)
             End If
             Exit Function
         Catch ex As Exception
@@ -2137,7 +2137,7 @@ UpdateBranchLastChqNo:
                     .TerminalID = pTerminalId
                     .OprRunDate = Now
                     .OprUserId = pUserId
-                    .InsertUpdateRecord(DataUpdateEnum.enuInsertData)
+                    .InsertUpdateRecord(DataUpdateEnum.Insert)
                 End With
             Next
             Exit Function
@@ -2190,7 +2190,7 @@ UpdateBranchLastChqNo:
                     .TerminalID = pTerminalId
                     .OprRunDate = Now
                     .OprUserId = pUserId
-                    .InsertUpdateRecord(DataUpdateEnum.enuInsertData)
+                    .InsertUpdateRecord(DataUpdateEnum.Insert)
                 End With
             Next
             Exit Function
@@ -2233,7 +2233,7 @@ UpdateBranchLastChqNo:
                         .BranchCode = lgBranchId
                         .AcNo = lngPlAc  ''PL AC NO
                         .CurrencyCode = gAcCurrency(dblAcNo)
-                        .CrDr = TransactionNatureEnum.enuCredit ''Credit
+                        .CrDr = TransactionNatureEnum.Credit ''Credit
                         .Amount = crChgAmt
                         .TrnType = 15
                         .BranchCode = lgBranchId
@@ -2255,18 +2255,18 @@ UpdateBranchLastChqNo:
                         ' object.
                         .TDBatchNumber = mTDBatchNumber
                         .ScrollID = mScroll
-                        .InsertUpdateRecord(DataUpdateEnum.enuInsertData)
+                        .InsertUpdateRecord(DataUpdateEnum.Insert)
                         VoucherGenMsg = VoucherGenMsg & String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1410"), .TrnAuto, crChgAmt) & "|"
                         ' As in GenerateChargesVouchers, clearing TrnAuto makes the debit a new
                         ' voucher while every other field carries over from the credit.
                         .TrnAuto = 0
                         .AcNo = dblAcNo
-                        .CrDr = TransactionNatureEnum.enuDebit
+                        .CrDr = TransactionNatureEnum.Debit
                         .TrnProcessType = 5
                         .Particulars = "Cheque Book Postage Charges"
                         .TDBatchNumber = mTDBatchNumber
                         .ScrollID = mScroll
-                        .InsertUpdateRecord(DataUpdateEnum.enuInsertData)
+                        .InsertUpdateRecord(DataUpdateEnum.Insert)
                         VoucherGenMsg = VoucherGenMsg & String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1411"), .TrnAuto, crChgAmt) & "|" & strAcMsg
                     End With
                 End If

@@ -139,7 +139,7 @@ Partial Public Class bClearingTransactions
                                         .GLPL.ClearBalance = .GLPL.ClearBalance + Amount
                                         .GLPL.PendingClg = .GLPL.PendingClg - Amount
 
-                                        ReleaseClearing = .GLPL.InsertUpdateRecord(DataUpdateEnum.eModify)
+                                        ReleaseClearing = .GLPL.InsertUpdateRecord(DataUpdateEnum.Update)
 
                                     ' Government accounts get no balance change here.
                                     ' ReleaseClearing keeps the True from the account lookup, so
@@ -202,22 +202,22 @@ Partial Public Class bClearingTransactions
                                                 End If
                                             End If
 
-                                            ReleaseClearing = .InsertUpdateRecord(DataUpdateEnum.eModify)
+                                            ReleaseClearing = .InsertUpdateRecord(DataUpdateEnum.Update)
                                         End With
 
-                                        ReleaseClearing = .AccountMaster.InsertUpdateRecord(DataUpdateEnum.eModify)
+                                        ReleaseClearing = .AccountMaster.InsertUpdateRecord(DataUpdateEnum.Update)
 
                                     Case VTypes.eBonaFideCurrentType
                                         .AccountMaster.ClearBalance = .AccountMaster.ClearBalance + Amount
                                         .AccountMaster.PendingClg = .AccountMaster.PendingClg - Amount
 
-                                        ReleaseClearing = .AccountMaster.InsertUpdateRecord(DataUpdateEnum.eModify)
+                                        ReleaseClearing = .AccountMaster.InsertUpdateRecord(DataUpdateEnum.Update)
 
                                     Case Else
                                         .AccountMaster.ClearBalance = .AccountMaster.ClearBalance + Amount
                                         .AccountMaster.PendingClg = .AccountMaster.PendingClg - Amount
 
-                                        ReleaseClearing = .AccountMaster.InsertUpdateRecord(DataUpdateEnum.eModify)
+                                        ReleaseClearing = .AccountMaster.InsertUpdateRecord(DataUpdateEnum.Update)
                                 End Select
                             End With
 
@@ -225,7 +225,7 @@ Partial Public Class bClearingTransactions
                             ' the account save succeeded.
                             If ReleaseClearing Then
                                 Status = 3 'posted
-                                ReleaseClearing = InsertUpdateRecord(DataUpdateEnum.eModify)
+                                ReleaseClearing = InsertUpdateRecord(DataUpdateEnum.Update)
                                 'ONLY third party Receipt (Grant) in Government transaction is updated
                                 '(Grant -1 )
                                 'Valid=1 for third party receipt amount
@@ -233,7 +233,7 @@ Partial Public Class bClearingTransactions
                                     objGov = New bTrnGovernment
                                     If objGov.GetRecord(ValueAuto, ValueDate, BranchCode) Then
                                         objGov.Valid = 1
-                                        objGov.InsertUpdateRecord(DataUpdateEnum.eModify)
+                                        objGov.InsertUpdateRecord(DataUpdateEnum.Update)
                                     End If
                                 End If
                                 'for other base type voucher update(Voucher AutoNumber is used to identify the entry)
@@ -242,7 +242,7 @@ Partial Public Class bClearingTransactions
                                     objUtility = New bTrnUtility
                                     If objUtility.GetRecord(ValueAuto, ValueDate, BranchCode) Then
                                         objUtility.Valid = 1
-                                        objUtility.InsertUpdateRecord(DataUpdateEnum.eModify)
+                                        objUtility.InsertUpdateRecord(DataUpdateEnum.Update)
                                     End If
                                 End If
 
@@ -264,7 +264,7 @@ Partial Public Class bClearingTransactions
                                         .remtnode = EntryNode
                                         .realisedate = TrnDate
                                         If .GetRecord(BranchCode, operation, SlipNo, ChqNo, Nothing) Then
-                                            .InsertUpdateRecord(DataUpdateEnum.eModify)
+                                            .InsertUpdateRecord(DataUpdateEnum.Update)
                                             .SaveAll()
                                         End If
                                     End With
@@ -280,7 +280,7 @@ Partial Public Class bClearingTransactions
                                         ' The fields are passed in reverse order: the second "@"
                                         ' part first, then the first.
                                         If .GetRecord(ArrPar(1), ArrPar(0), True, False) Then
-                                            .InsertUpdateRecord(DataUpdateEnum.eModify)
+                                            .InsertUpdateRecord(DataUpdateEnum.Update)
                                             .SaveAll()
                                         End If
                                     End With
@@ -306,7 +306,7 @@ Partial Public Class bClearingTransactions
                                 ' start of this credit, then saved.
                                 ObjTrnClgDetails.CreditDate = WorkingDate
 
-                                ReleaseClearing = ObjTrnClgDetails.InsertUpdateRecord(DataUpdateEnum.eModify)
+                                ReleaseClearing = ObjTrnClgDetails.InsertUpdateRecord(DataUpdateEnum.Update)
                                 If Not ReleaseClearing Then
                                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0387") & "|"
                                     Exit Function

@@ -168,10 +168,10 @@ Partial Public Class bClearingTransactions : Inherits BusinessCommon
             rsClg = New dClearingTransactions
             ' On update, the table already loaded by GetRecord is kept. Its Rows(0) is the row
             ' FillRs overwrites, so an update needs a prior successful load.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.InsertData Then
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
             End If
-            If UpdateMode = DataUpdateEnum.InsertData Then
+            If UpdateMode = DataUpdateEnum.Insert Then
 
                 rsRun = New dRunningNumbers
                 WorkingDate = FetchWorkingDate(BranchCode)
