@@ -84,7 +84,7 @@ Partial Public Class dCustomerAlerts
             End If
 
             ' When neither channel is left, no alert is queued and no parameter row is saved.
-            If ((Val(TmpDT.Rows(0)("wapallowed").ToString)) <> 1) And ((Val(TmpDT.Rows(0)("EmailAlert1").ToString)) <> AlertYesNo.Yes) Then
+            If ((Val(TmpDT.Rows(0)("wapallowed").ToString)) <> 1) And ((Val(TmpDT.Rows(0)("EmailAlert1").ToString)) <> YesNoEnum.Yes) Then
                 Exit Sub
             End If
 
@@ -110,9 +110,9 @@ Partial Public Class dCustomerAlerts
             End If
 
             If Val(TmpDT.Rows(0)("wapallowed").ToString) = 1 Then
-                aRow("MobileAlert") = AlertYesNo.Yes
+                aRow("MobileAlert") = YesNoEnum.Yes
             Else
-                aRow("MobileAlert") = AlertYesNo.No
+                aRow("MobileAlert") = YesNoEnum.No
             End If
             aRow("Priority") = 1
             aRow("ProviderID") = TmpDT.Rows(0)("ProviderId")
@@ -123,10 +123,10 @@ Partial Public Class dCustomerAlerts
 
             If Val(TmpDT.Rows(0)("EmailAlert1").ToString) = 1 Then
                 aRow("Email") = TmpDT.Rows(0)("EmailID")
-                aRow("EmailAlert") = AlertYesNo.Yes
+                aRow("EmailAlert") = YesNoEnum.Yes
                 aRow("EmailSubject") = "SI Not Executed " & TmpDT.Rows(0)("AcNo") & " " & mvarBankShortName
             Else
-                aRow("EmailAlert") = AlertYesNo.No
+                aRow("EmailAlert") = YesNoEnum.No
             End If
             tblAlerts.Rows.Add(aRow)
 
@@ -245,7 +245,7 @@ Partial Public Class dCustomerAlerts
                     TmpDT.Rows(I)("wapallowed") = 0
                 End If
 
-                If ((Val(TmpDT.Rows(I)("wapallowed").ToString)) <> 1) And ((Val(TmpDT.Rows(I)("EmailAlert1").ToString)) <> AlertYesNo.Yes) Then
+                If ((Val(TmpDT.Rows(I)("wapallowed").ToString)) <> 1) And ((Val(TmpDT.Rows(I)("EmailAlert1").ToString)) <> YesNoEnum.Yes) Then
                     Continue For
                 End If
 
@@ -275,9 +275,9 @@ Partial Public Class dCustomerAlerts
                 End If
 
                 If Val(TmpDT.Rows(I)("wapallowed").ToString) = 1 Then
-                    aRow("MobileAlert") = AlertYesNo.Yes
+                    aRow("MobileAlert") = YesNoEnum.Yes
                 Else
-                    aRow("MobileAlert") = AlertYesNo.No
+                    aRow("MobileAlert") = YesNoEnum.No
                 End If
                 aRow("Priority") = 1
                 aRow("ProviderID") = TmpDT.Rows(I)("ProviderId")
@@ -288,10 +288,10 @@ Partial Public Class dCustomerAlerts
 
                 If Val(TmpDT.Rows(I)("EmailAlert1").ToString) = 1 Then
                     aRow("Email") = TmpDT.Rows(I)("EmailID")
-                    aRow("EmailAlert") = AlertYesNo.Yes
+                    aRow("EmailAlert") = YesNoEnum.Yes
                     aRow("EmailSubject") = "Letter Of Credit Expiry Due " & TmpDT.Rows(I)("AcNo") & " " & mvarBankShortName
                 Else
-                    aRow("EmailAlert") = AlertYesNo.No
+                    aRow("EmailAlert") = YesNoEnum.No
                 End If
                 tblAlerts.Rows.Add(aRow)
 
