@@ -261,6 +261,7 @@ Public Class EnumClass
         SuitFile
         Decree
         NPA
+        PartDormant
     End Enum
 
     Public Enum AccountTypeEnum
@@ -746,6 +747,7 @@ Public Class EnumClass
         Expenditure
         Liability
         Income
+        Trading
     End Enum
 
     Public Enum BankCrLineStatusEnum
@@ -845,6 +847,8 @@ Public Class EnumClass
         FennoMex
         CyvaZa
         CydeNex
+        Overseas
+        NonScheduledUCB
     End Enum
 
     Public Enum BankNatureEnum
@@ -1086,6 +1090,18 @@ Public Class EnumClass
         IslamicBank
         TortezaCentralCoOpBank
         JuspayPayGate
+        enmBankNature_BranchBanking
+        Islamic_Afghani
+        IBA
+        British
+        Islamic_Dinar
+        Islamic_Rupee
+        ES
+        PRIRIBEX
+        SELRETOR
+        Bank_ZoneOffice
+        Cooperative_Specified_Bank
+        Deposit_Taking_Banking
     End Enum
 
     Public Enum BankNatureLDB
@@ -1140,6 +1156,8 @@ Public Class EnumClass
         FOutstation
         FLocal
         FClearing
+        Outward
+        Purchased
     End Enum
 
     Public Enum BaseType
@@ -1153,6 +1171,7 @@ Public Class EnumClass
         Employee
         Split
         Assets
+        SOCIETYAC
     End Enum
 
     Public Enum BaseTypeEnum
@@ -1490,6 +1509,7 @@ Public Class EnumClass
 
     Public Enum BranchConst
         ALLBRANCHES
+        SuperControllerBranch
     End Enum
 
     Public Enum BranchMastTokenTypesEnum
@@ -2795,6 +2815,7 @@ Public Class EnumClass
 
     Public Enum EnumOperationMode
         Singly
+        SingleOrAnyOne
     End Enum
 
     Public Enum EnumPenalIntCalcProcess
@@ -2834,11 +2855,14 @@ Public Class EnumClass
         OBC_REGISTER_BOOK_RECEIPT
         OBC_REGISTER_BOOK_REALISE
         OBC_BOOK_REGISTER
+        rptDcbStatment
     End Enum
 
     Public Enum enumReportName
         BranchWiseDABandCashOnHand
         DailyDepositPositionBMA
+        Rpt_RemDDDUpReg
+        Rpt_RemDDCanReg
     End Enum
 
     Public Enum EnumSignatoriesProcess
@@ -2848,6 +2872,8 @@ Public Class EnumClass
     Public Enum enumStatus
         statusDeleted
         statusGood
+        CBS_STATUS_PENDING_TO_MAJOR
+        CBS_STATUS_IRREGULAR
     End Enum
 
     Public Enum EnumTDInterestReference
@@ -3133,6 +3159,7 @@ Public Class EnumClass
         pnAccountPayableGL
         GLPayable
         GLReceivalbe
+        ReceiptPayment
     End Enum
 
     Public Enum GLRPSELECTTYPE
@@ -3222,6 +3249,7 @@ Public Class EnumClass
         BalBookGrpSubGrp
         StatmentListMultiBalGroupNPA
         saccountbalshort
+        AccountRiskCategorySummaryReport
     End Enum
 
     Public Enum ICCRemittanceOperationType
@@ -4138,6 +4166,7 @@ Public Class EnumClass
     Public Enum ProgIdEnum
         prgidDDIssueRegChennai
         prgidddissueregister
+        EVBEFENLedgerStatement
     End Enum
 
     Public Enum QueryType
@@ -4439,6 +4468,9 @@ Public Class EnumClass
         HTML
         EXcel
         NormalBS
+        Horizontal
+        Landscape
+        rptSummary
     End Enum
 
     Public Enum ReversalTypeEnum
@@ -4638,6 +4670,8 @@ Public Class EnumClass
         eRptFileOption_Text
         CrystalWebReport
         rftCrystal
+        ENGLISHREPORT
+        RPF
     End Enum
 
     Public Enum RTGSMessageType
@@ -5900,6 +5934,8 @@ Public Class EnumClass
 
     Public Enum TranStatusEnum
         PayOrder
+        Cleared
+        Pending
     End Enum
 
     Public Enum TransTypeEnum
@@ -6021,6 +6057,10 @@ Public Class EnumClass
 
     Public Enum TypeOfProductEnum
         InsuranceAc
+        Current
+        Loan
+        Saving
+        TermDeposit
     End Enum
 
     Public Enum UserAuthoEnum
@@ -6071,6 +6111,7 @@ Public Class EnumClass
         CashIn
         Clearing
         Transfer
+        TransferAccountingEntry
     End Enum
 
     Public Enum VoucherTakingModule
@@ -6100,6 +6141,17 @@ Public Class EnumClass
         Debit
         AccountClosed
         CVT
+        Computerised
+        Manual
+        Corporate
+        GVoucher
+        Voucher
+        JournalCredit
+        TransferCredit
+        TransferDebit
+        RecordedInt
+        PayChq
+        InterestAccrued
     End Enum
 
     Public Enum VoucherTypesEnum
@@ -6931,4 +6983,738 @@ Public Class EnumClass
         Yes = 1
     End Enum
 
+    Public Enum BillKind
+        OwnBranch
+        OtherBranch
+        OtherInstitute
+        AgentBranch
+    End Enum
+
+    Public Enum eAccountType
+        ACCOUNT_TYPE_CASHCREDIT
+        ACCOUNT_TYPE_LOANS
+        Cash
+        Deposit
+        DepositLoans
+        DepositsScheme
+        FDAccounts
+        Guarantee
+        ID_CC_ACCOUNT
+        ID_LOAN_ACCOUNT
+        Loan
+        Loans
+        Locker
+        RecurringAccount
+        SBAccounts
+        Saving
+        TermDeposit
+        eCurrentAndSavings
+        eDeposits
+        eGLPL
+        eLoans
+        eLocker
+        ePayorder
+    End Enum
+
+    Public Enum eDepositOption
+        ExtensionOnly
+        DepDateChange
+        AcNoChange
+    End Enum
+
+    Public Enum eFixedDepositOptionType
+        IntReversal
+        RateChange
+        RenewalRequest
+    End Enum
+
+    Public Enum enumLineType
+        enmLineType_SingleLine
+        enmLineType_Total2
+        enmLineType_Total3
+    End Enum
+
+    Public Enum EnumTransactionReasonCode
+        CBS_TRANS_REASON_CODE_INOP_AC_ACTIVET
+        CBS_TRANS_REASON_CODE_DORMANT_AC_ACTIVET
+    End Enum
+
+    Public Enum ern_Such_Line_Type
+        Next_Line
+        Page_Break
+        Page_End
+    End Enum
+
+    Public Enum GLBalanceSheetType
+        AssetOrExpense = 1
+        LiabilityOrIncome = 2
+    End Enum
+
+    Public Enum PatternTypeEnum
+        TDS
+    End Enum
+
+    Public Enum PrintVouEnum
+        Printed = 1
+    End Enum
+
+    Public Enum RemitBrParameterEnum
+        Printing
+    End Enum
+
+    Public Enum UserDeptWiseAuth
+        EnableDeptWiseAuth = 1
+    ' Report numbers and options named by the 008 report classes (issue 11).
+    Public Enum EnumTrnScroll
+        Transfer
+        BranchWise
+    End Enum
+
+    Public Enum BorrorAdv
+        AdvanceAccounts
+        BorrowingAccounts
+    End Enum
+
+    Public Enum CardRequestStatus
+        Embossing
+        ISOResponsed
+    End Enum
+
+    Public Enum eAccountType
+        SBAccounts
+        FDAccounts
+        RecurringAccount
+        DepositLoans
+        DepositsScheme
+        ID_LOAN_ACCOUNT
+        ID_CC_ACCOUNT
+        eLocker
+        eGLPL
+        eDeposits
+        eLoans
+        eCurrentAndSavings
+        ePayorder
+        Saving
+        ACCOUNT_TYPE_CASHCREDIT
+        ACCOUNT_TYPE_LOANS
+    ' Enums that 007 files name without the EnumClass prefix (through Imports ...EnumClass); members as
+    ' the callers use them (issue 14).
+    Public Enum EnIbcStatus
+        IBCModified
+        IBCBookSupAuth
+        IBCChqReceived
+        IBCChqRealised
+        IBCChqReturned
+        IBCChqRemitted
+        IBCChqRemitAuth
+        IBCReturned
+        IBCReturnAuth
+        IBCAccepted
+    End Enum
+
+    Public Enum enumPinTypes
+        TrnPin
+        TrnPin2
+        MobBankPin
+        MobTrnPin1
+        MobTrnPin2
+    End Enum
+
+    Public Enum enuVoucherType
+        VchInterestCredit
+        VchPenalInterest
+        VchTermAcDebitInterest
+        VchInterestRealisation
+        InterestType
+    End Enum
+
+    Public Enum eAuthorised
+        Pending
+        notAuthorised
+        Authorised
+        correction
+        closingAuthorisation
+    End Enum
+
+    Public Enum BCPOStatus
+        Remitted
+        Paid
+        Stop_Payment
+        Duplicate_Issued
+        Revalidated
+    End Enum
+
+    Public Enum EnumAuthorisationStatus
+        Auth_Reversed
+        Auth_Modify
+        Auth_Authorised
+        UnAuthorised
+    End Enum
+
+    Public Enum ChequeStatus
+        Paid
+        Cleared
+        Lost
+        Unpaid
+    End Enum
+
+    Public Enum TypeOfAccount
+        LoanAccount
+        OperativeAccount
+        SBAccount
+        Receipts_Payments
+        TTAccount
+    End Enum
+
+    Public Enum OBCBaseType
+        InwBaseType
+        BaseType
+        BuyerBaseType
+        OBCParty
+    End Enum
+
+    Public Enum DBTrnTypeEnum
+        Debit_PayableAccount
+        Trsf_From_Party_Ac
+        Receipt_By_Cash
+    End Enum
+
+    Public Enum ProvisionBase
+        Interest
+        UnSecurity
+        Principal
+    End Enum
+
+    Public Enum EnumProvisionType
+        ProvisionOnInterest
+        ProvisionOnSecured
+        ProvisionOnUnsecured
+    End Enum
+
+    Public Enum EnOCCStatus
+        Returned
+        Closed
+        Lost
+    End Enum
+
+    Public Enum OBCStatus
+        OBCStatusTranferred
+        OBCStatusRealised
+        OBCStatusClosed
+    End Enum
+
+    Public Enum iBase
+        enuICC
+        enuIBC
+    End Enum
+
+    Public Enum GetTransType
+        Interest_Debit_Applied
+        Transfer_to_Applied_Accounts
+    End Enum
+
+    Public Enum enuTrnType
+        TrnTypeInterestApply
+        TrnTypeContra
+    End Enum
+
+    Public Enum AccountTrnTypeEnum
+        Accumulated
+        Interest
+    End Enum
+
+    Public Enum EnumAuthorise
+        Authorised
+        NotAuthorised
+    End Enum
+
+    Public Enum EnumAcInfo
+        Open
+        Allocated
+    End Enum
+
+    Public Enum NPAReason
+        EffectiveDateOfAcquiNPAAcSoldOn
+        DailyBasis
+    End Enum
+
+    Public Enum Boolean_Dr_Cr
+        CR
+        DR
+    End Enum
+
+    Public Enum DrInterestIndicator
+        ComputeInterestOnPerfectAssets
+        DoNotComputeInterest
+    End Enum
+
+    Public Enum NPANature
+        NPAInterestProvision
+        NPAPrincipalProvision
+    End Enum
+
+    Public Enum AccountType
+        AdvancesAc
+        LoanAccount
+    End Enum
+
+    Public Enum EnumNPACode
+        NPA1
+        NPA2
+    End Enum
+
+    Public Enum TrnTypes
+        AmortiseInterestWithChargeCutting
+        OCCDiffInterest
+        Transfer
+        NewLoanLedgerfees
+    End Enum
+
+    Public Enum eValidationMode
+        WithKey
+        ForDelete
+    End Enum
+
+    Public Enum TranType
+        AccountDebited
+        AccountCredited
+    End Enum
+
+    Public Enum OCCOBCBaseType
+        OCCOBCBaseType_SightBills
+        OCCOBCBaseType_BillsForDiscount
+    End Enum
+
+    Public Enum enOBCAccounts
+        OBCAccountsBillPurchase
+        OBCAccountsBillDiscount
+    End Enum
+
+    Public Enum EnOBCDrCr
+        DE
+        CI
+    End Enum
+
+    Public Enum SpaceEnum
+        OBC
+        CHN
+    End Enum
+
+    Public Enum enumBaseType
+        BasePOD
+        BaseTermDeposit
+    End Enum
+
+    Public Enum TransType
+        Contra
+        PurchaseOfDemandDraft
+        TransferWithdraw
+    End Enum
+
+    Public Enum enumUserTypes
+        IBBank
+    End Enum
+
+    Public Enum enumEBankAvailability
+        Allowed
+    End Enum
+
+    Public Enum TransactionNature
+        Credit
+    End Enum
+
+    Public Enum enuTransactionType
+        AutoJV
+    End Enum
+
+    Public Enum LimitProcessAgainst
+        Securityline
+    End Enum
+
+    Public Enum enumBaseRBI
+        Clean
+    End Enum
+
+    Public Enum eStatus
+        Closed
+    End Enum
+
+    Public Enum eAccountInspectionType
+        PendingForInspection
+    End Enum
+
+    Public Enum BaseTypes
+        Savings
+        Current
+        Minor
+        OverDraftCash
+        CC
+        BankGuarantee
+        Loans
+        DailyDeposits
+        Customer
+        GLPL
+        Loan
+    End Enum
+
+    Public Enum TableNames
+        LoanRebate
+    End Enum
+
+    Public Enum VoucherNumbers
+        LoanRebate
+    End Enum
+
+    Public Enum eAccountBaseType
+        eInventoryBaseType
+        eDepositBaseType
+        Loan
+    End Enum
+
+    Public Enum InterestCalcType
+        FD
+    End Enum
+
+    Public Enum InterestPaymentRestFD
+        Monthly
+    End Enum
+
+    Public Enum EnumInstrumentType
+        DailyTransactions
+    End Enum
+
+    Public Enum EnumDataUpdate
+        Insert_
+    End Enum
+
+    Public Enum EnumProcess
+        Completed
+    End Enum
+
+    Public Enum Boolean_Int
+        [True]
+    End Enum
+
+    Public Enum EnumIntIndicator
+        DOTRENDATE_INTJV
+    End Enum
+
+    Public Enum TrnTypeGroup
+        BillsType
+    End Enum
+
+    Public Enum PostingModule
+        OCC
+    End Enum
+
+    Public Enum eGeneralStatus
+        Closed
+    End Enum
+
+    Public Enum eAccountType
+        Deposit
+        Loan
+        Cash
+        TermDeposit
+    End Enum
+
+    Public Enum eBaseTypes
+        BT_CURACC
+        BT_DEPOSIT
+        btGlobal
+        btLoan
+        btOperative
+        btTermDeposit
+    End Enum
+
+    Public Enum ACStatus
+        gconAcStaDebitConditions
+    End Enum
+
+    Public Enum ACReports
+        rptLoanAcLienCRAR
+        rptMonthlyDemandCollection
+        rptCompromiseLoanDetails
+    End Enum
+
+    Public Enum CReportIndex
+        SqlQueryList
+        NPA_Slab_Wise
+        LoanOverDue
+    End Enum
+
+    Public Enum CallingProjectCode
+        Rep9022
+    End Enum
+
+    Public Enum CommonReportCode
+        PeriodWiseDeposit
+        GetFreezeAccounts
+        GetFreezeCustomerList
+    End Enum
+
+    Public Enum CtrlRepPlus
+        ControlFormReg
+        VELTAZOSalaryReport
+        KGBSCSTFarmersReport
+    End Enum
+
+    Public Enum ENReportList
+        INTERESTACCCRUEDREPORT
+        InsurancePremiumDetailReport
+        InsurancePremiumSummaryReport
+        InterBankBorrowingReport
+        RatioAnalysisReport
+    End Enum
+
+    Public Enum ERP
+        DailyDepositCheckList
+        DailyDepositGrScrolls
+        DailyDepositColIndFullRegister
+        DailyDepositActuals
+        DailyDepositDefaulters
+        AgentWiseCollection
+        DailyDepositBalanceBook
+        DailyDepositGrScrollsCollind
+        BalanceConfirmation
+    End Enum
+
+    Public Enum EnumReportList
+        AdvanceInspectionSecDueList
+        SecurityDueRegister
+    End Enum
+
+    Public Enum RemitRegister
+        ALL_Register
+    End Enum
+
+    Public Enum RemitTrntype
+        DD_CANCEL
+        DD_REVALIDATE
+    End Enum
+
+    Public Enum Report
+        UserLevelRegister
+        BranchStatus
+        MobileBakingAlert
+    End Enum
+
+    Public Enum ReportCode
+        GetMaxDebitBal
+        GetPartyStatementDatewise
+        TransactionCheckList
+        GetBackUpDetails
+        GetClgBankwiseTotalData
+        GetClgBankwiseListingData
+        GetControllingBranchData
+    End Enum
+
+    Public Enum ReportList
+        Trial_Balance_With_PL
+        TrialBalanceIndex_Landscape
+        Trial_Balance_Landscape
+        Trial_Balance
+        Trial_Balance_Indexed
+        Supplementary
+        SurityForLoanReport
+    End Enum
+
+    Public Enum ReportName
+        RepCashDeno_With
+        RepCashDenoVault
+        RepCashDeno_Without
+        RepCashDeno_Without_Vault
+        Cash_PaidSummary
+        Cash_Paid
+        Cash_PaidVault
+    End Enum
+
+    Public Enum ReportNos
+        rpt_GetLoanSecurityRegister
+        rpt_AdvanceLoanTurnOverReport
+    End Enum
+
+    Public Enum ReportOnScreenApproach
+        AcssTransactionReport
+        ChangeHistoryDayEndReport
+    End Enum
+
+    Public Enum ReportVchType
+        ECSByDate
+        ECSBranchWise
+        ECSMonthlyNBranchwise
+        ECSRejectionSummary
+    End Enum
+
+    Public Enum Reports
+        SecurityWiseReport
+        SecurityWiseReportSumm
+        DemandCollection
+        DemandCollection2
+        DCRRegister
+        DCRRegister2
+        DCRRegister3
+        DCRRegister4
+    End Enum
+
+    Public Enum ReportsIC
+        LoanDisbursed
+        GoldPurchase
+    End Enum
+
+    Public Enum SBRegister
+        CurrencyRate
+        CPCSRReg
+        CPCSRegDateWise
+        CapitalIssue
+        CalpitalBidderReport
+    End Enum
+
+    Public Enum ScheduleTypes
+        ScheduleTypeWise
+    End Enum
+
+    Public Enum TypeOfAppCall
+        Today_s_Call
+        Old_Call
+        Both_Call
+    End Enum
+
+    Public Enum VSForReports
+        CustomerGrpWise
+        bTaxDeductedSummary
+        bTDSPartySummary
+        ChequeBkStockReg
+        ChkBkDespatch
+        NonBankingPayReg
+        mSupplierReg
+    End Enum
+
+    Public Enum ePrintAndReportList
+        LCTR
+        LCTRSummery
+        StatEmailDet
+        EmailStatSummery
+        BranchWiseClearingView
+    End Enum
+
+    Public Enum eReportNames
+        BorrAcLedgerSt
+        EVBEFENDailyPos
+        EVBEFENBorLoanRepaymentSche
+        BorrLoanRepayScheDetail
+        EVBEFENLoanRepaymentSche
+        LoanRepaymentSCheduleEVBEFENDetail
+    End Enum
+
+    Public Enum enumRptName
+        RptFLDSIQPat
+        RptITRatePat
+        RptTDRatePat
+        RptCrREC
+        RptTaxPatt
+        VATPattern
+        RptHoCashPos
+    End Enum
+
+    Public Enum rptFiles
+        GetCustNoChangeHistoryReport
+    End Enum
+
+    Public Enum REFERENCE_MODULE_CODE
+        CLUB_REPORT
+        SecRegPrintSecAcTypeWiseClubSumm
+        SecurityRegister17
+        SecurityRegister17Sum
+        SecurityRegister5
+    End Enum
+
+    Public Enum REPORT_HEADER
+        InTroDucerWise
+        OutWardClearingVoucher
+    End Enum
+
+    Public Enum CRPTID
+        RD_PERIODWISEDEPOSIT
+        RD_DCBCOMPONENTWISE
+        RW_PRODUCT
+    End Enum
+
+    Public Enum enumReports
+        Rep_CreditAdvice
+        Rep_SlipBookingData
+        Rep_MofGlobalchqReport
+        CashierwiseSummaryScroll
+        REJECTION_REASON_REPORT
+        RETIRE_EMPLOYEE_AC_LIST
+        NewAccountOpeningHD
+        Customer_Document
+        SeniorCitizen_Reg
+        ForwardBooking_Reg
+        OffLine_Limit_Entry
+        Clearing_Banks
+        Clearing_Branches
+        HO_Clearing_Banks
+        HoExtract
+        RptALMFdPeriodAmt
+        ID_LOAN_ACCOUNT
+        ID_CC_ACCOUNT
+        eLoans
+        eCurrentAndSavings
+        ePayorder
+        Saving
+        eGLPL
+        eDeposits
+        eLocker
+        ACCOUNT_TYPE_CASHCREDIT
+        ACCOUNT_TYPE_LOANS
+    End Enum
+
+    Public Enum DataTransferFromClass
+        FromOtherClass
+    End Enum
+
+    Public Enum iPay
+        ddOnPressrdPay
+    End Enum
+
+    Public Enum IncomeLekageCategory
+        ChargesSaved
+    End Enum
+
+    Public Enum OBCAuthoType
+        OBCAuthoType_Supervised
+    End Enum
+
+    Public Enum ChannelEnum
+        Normal
+    End Enum
+
+    Public Enum VouEnum
+        OBC_VCH_CLEAR
+    End Enum
+
+    Public Enum InstrumentType
+        SystemGenerated
+    End Enum
+
+    Public Enum enumModId
+        Occ
+    End Enum
+
+    Public Enum enumBankNatureCode
+        BankNatureCode
+    End Enum
+
+    Public Enum BillType
+        OutStandingType
+    End Enum
+
 End Class
+
+''' <summary>
+''' The database a data class sends a statement to (IBB: the inter-bank club database of TrnNetClub).
+''' </summary>
+Public Enum Database
+    IBB
+End Enum
