@@ -1585,16 +1585,6 @@ Public Class EnumClass
         Low
     End Enum
 
-    Public Enum TranType
-        CrVoucher
-        DrVoucher
-        DrBCVoucher
-        DepositTrn
-        TransferTrn
-        ValidTrn
-        TransferFromCashier
-    End Enum
-
     Public Enum UserDeptWiseAutho
         UsedFor
     End Enum
@@ -7278,6 +7268,13 @@ Public Class EnumClass
     Public Enum TranType
         AccountDebited
         AccountCredited
+        CrVoucher
+        DrVoucher
+        DrBCVoucher
+        DepositTrn
+        TransferTrn
+        ValidTrn
+        TransferFromCashier
     End Enum
 
     Public Enum OCCOBCBaseType
