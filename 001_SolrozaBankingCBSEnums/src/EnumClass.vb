@@ -1585,6 +1585,18 @@ Public Class EnumClass
         Low
     End Enum
 
+    Public Enum TranType
+        CrVoucher
+        DrVoucher
+        DrBCVoucher
+        DepositTrn
+        TransferTrn
+        ValidTrn
+        TransferFromCashier
+        AccountDebited
+        AccountCredited
+    End Enum
+
     Public Enum UserDeptWiseAutho
         UsedFor
     End Enum
@@ -7055,6 +7067,8 @@ Public Class EnumClass
     Public Enum UserDeptWiseAuth
         EnableDeptWiseAuth = 1
     ' Report numbers and options named by the 008 report classes (issue 11).
+    End Enum
+
     Public Enum EnumTrnScroll
         Transfer
         BranchWise
@@ -7070,25 +7084,7 @@ Public Class EnumClass
         ISOResponsed
     End Enum
 
-    Public Enum eAccountType
-        SBAccounts
-        FDAccounts
-        RecurringAccount
-        DepositLoans
-        DepositsScheme
-        ID_LOAN_ACCOUNT
-        ID_CC_ACCOUNT
-        eLocker
-        eGLPL
-        eDeposits
-        eLoans
-        eCurrentAndSavings
-        ePayorder
-        Saving
-        ACCOUNT_TYPE_CASHCREDIT
-        ACCOUNT_TYPE_LOANS
-    ' Enums that 007 files name without the EnumClass prefix (through Imports ...EnumClass); members as
-    ' the callers use them (issue 14).
+
     Public Enum EnIbcStatus
         IBCModified
         IBCBookSupAuth
@@ -7408,12 +7404,6 @@ Public Class EnumClass
         Closed
     End Enum
 
-    Public Enum eAccountType
-        Deposit
-        Loan
-        Cash
-        TermDeposit
-    End Enum
 
     Public Enum eBaseTypes
         BT_CURACC
