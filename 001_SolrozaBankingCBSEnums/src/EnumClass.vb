@@ -7261,17 +7261,6 @@ Public Class EnumClass
         ForDelete
     End Enum
 
-    Public Enum TranType
-        AccountDebited
-        AccountCredited
-        CrVoucher
-        DrVoucher
-        DrBCVoucher
-        DepositTrn
-        TransferTrn
-        ValidTrn
-        TransferFromCashier
-    End Enum
 
     Public Enum OCCOBCBaseType
         OCCOBCBaseType_SightBills
