@@ -836,6 +836,10 @@ Public Class EnumClass
         NomineesBank
         SYNOROBank
         ZALLETOKar
+        SCB
+        SCB1
+        NonScheduledBanks
+        CreditCoOperativeSociety
     End Enum
 
     Public Enum BankNatureEnum
@@ -1264,6 +1268,9 @@ Public Class EnumClass
         TrustCC
         CorporateHouseCC
         HighNetworthIndCC
+        Saving
+        Current
+        DemandLoan
     End Enum
 
     Public Enum BCPOStatusEnum
@@ -2824,6 +2831,7 @@ Public Class EnumClass
 
     Public Enum EnumVoucherTypes
         Cash
+        InterestDistribution
     End Enum
 
     Public Enum eRequestID
@@ -3047,6 +3055,7 @@ Public Class EnumClass
 
     Public Enum GLAccountNatureEnum
         Liability
+        Transit
     End Enum
 
     Public Enum GLPLAccountNatureEnum
@@ -3254,6 +3263,8 @@ Public Class EnumClass
         Rates_IOCrRate
         Com
         Daily
+        PenalAmountRate
+        PenalIntRate
     End Enum
 
     Public Enum InterestTransEnum
@@ -3366,6 +3377,7 @@ Public Class EnumClass
 
     Public Enum LimitTypeEnum
         Fund_Based
+        Separate
     End Enum
 
     Public Enum LoanAccountStatusEnum
@@ -6827,6 +6839,7 @@ Public Class EnumClass
         PtrCommCash
         TellerClosingCashTfr
         VchType_ContraCash
+        pwdCashTrn
     End Enum
 
     Public Enum WanConnectionEnum
@@ -6843,6 +6856,95 @@ Public Class EnumClass
     Public Enum YesNoEnum
         No = 0
         Yes = 1
+    End Enum
+
+    ' Enums that 008 callers (files dD..dL, issue 8) use and no file held. Values are set only
+    ' where the calling code shows them.
+
+    Public Enum BankAudit
+        Audit
+    End Enum
+
+    Public Enum BranchAcType
+        HOAcct
+        HOATMACct
+    End Enum
+
+    ' D.CrDr codes the day-book selection filters on.
+    Public Enum DailyType
+        Debits
+        Credits
+        TDCash
+        TDTrans
+    End Enum
+
+    ' Direction a suspicious-transaction search filters on (crdr 1-3 credit, 4-6 debit).
+    Public Enum eTranType
+        Credit = 1
+        Debit = 2
+    End Enum
+
+    ' Kind a suspicious-transaction search filters on (crdr 1/4 cash, 2/5 clearing, 3/6 transfer).
+    Public Enum eTrnType
+        Cash = 1
+        Clearing = 2
+        Transfer = 3
+    End Enum
+
+    Public Enum EnumLoanBaseType
+        AccountCash
+    End Enum
+
+    ' Selection of the CC/OD/loan interest-paid list: NPA keeps drinterestind 2, Standard the rest.
+    Public Enum EnumNPA
+        All
+        NPA
+        Standard
+    End Enum
+
+    Public Enum enumSTRepType
+        BalanceSheet
+        ProfitAndLoss
+    End Enum
+
+    Public Enum enuTableCodeForChangeHist
+        AccountMaster
+    End Enum
+
+    ' VoucherTakenFrom codes of vouchers the scroll summaries leave out or pick.
+    Public Enum FundsTakenFrom
+        BatchTransfer
+        RemitPaid
+        DeptToDept
+    End Enum
+
+    ' FundsTrf flag of a day-ledger row (nvl(fundstrf,0)=1 marks a funds transfer) and the
+    ' voucher type of a department-to-department cash transfer.
+    Public Enum FundsTransferType
+        None = 0
+        FunsTrf = 1
+        DepToDeptCashTrf
+    End Enum
+
+    Public Enum PrintAdvice
+        no = 0
+    End Enum
+
+    Public Enum ReportNames
+        rptBlank
+        CustomerLiabilityRegister
+        CustomerTotLiabilitySec
+        CustomerTotLiabilityAll
+    End Enum
+
+    Public Enum TRAN
+        GuaranteeSanctionVerifyReject
+    End Enum
+
+    ' Debit crdr codes: 4 cash, 5 clearing, 6 transfer.
+    Public Enum TransactionDrCr
+        CashDR = 4
+        TransferDR = 6
     End Enum
 
 End Class

@@ -7,7 +7,6 @@ Imports Solroza.Banking.CBS.Enums
 
 Imports Functions
 Imports iCBSData.clsCBSDataBase
-Imports Solroza.Banking.CBS.Enums
 
 
 Partial Public Class dDCBTdStatement

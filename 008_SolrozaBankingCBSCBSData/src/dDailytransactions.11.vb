@@ -94,7 +94,7 @@ Partial Public Class dDailytransactions
                 "  and d.vouchertakenfrom = " & 1022 & " and d.status = 0 and d.authorised = 0 and d.type < 27 " & _
                 "  and d.branchcode = " & iBranchCode & " and d.scrollid = " & iBatchID
 
-            ElseIf DataBaseName = EnumClass.DataBaseTypeEnum.Oracle Then
+            ElseIf DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                 SqlQuery = "update trnothpayment t set t.status = 1 " & _
                     " where t.dailytrnno in (Select d.auto from dailyTransactions d" & _
                      " Where d.BranchCode = t.BranchCode And d.TrnDate = t.TrnDate And d.auto = t.dailytrnno " & _

@@ -332,7 +332,7 @@ Partial Public Class dDailytransactions
             ' The monthly table is chosen from pTrnDate, not pWorkingDate. A back-dated entry
             ' therefore lands in the table of the month it is dated in. GetNextAutoForBackDatedTrn
             ' builds the same name, and the two must stay in step.
-            strTable = "Trn" & GetMonthName(pTrnDate.Month) & pTrnDate.Year
+            strTable = "Trn" & GetMonthName(pTrnDate.Month, True) & pTrnDate.Year
             rsTmp = GetRecord(0, pTrnDate, 0, "", Nothing)
             rsTmp.TableName = strTable
             CN = cnOpenSP()
@@ -378,7 +378,7 @@ Partial Public Class dDailytransactions
             NewRow.Item("CurrencyAmount") = pAmount
             rsTmp.Rows.Add(NewRow)
             If Not blnValidateOnly Then
-                blnInsert = UpdateDataTable(rsTmp, , CN, Trans)
+                blnInsert = UpdateDataTable(rsTmp, False, CN, Trans)
             Else
                 blnInsert = True
             End If
@@ -445,7 +445,7 @@ Partial Public Class dDailytransactions
             rsTmp.Rows.Add(NewRow)
 
             If Not blnValidateOnly Then
-                blnInsert = UpdateDataTable(rsTmp, , CN, Trans)
+                blnInsert = UpdateDataTable(rsTmp, False, CN, Trans)
             Else
                 blnInsert = True
             End If
@@ -567,7 +567,7 @@ Partial Public Class dDailytransactions
         Dim strTable As String
 
         Try
-            strTable = "Trn" & GetMonthName(TrnDate.Month) & TrnDate.Year
+            strTable = "Trn" & GetMonthName(TrnDate.Month, True) & TrnDate.Year
             ' An empty branch/date gives max(auto) = NULL, which becomes 0 and then 0 + 1 = 1.
             strQuery = "select " & GetIsNullForSQL() & "(max(auto),0)+1 as NewValue from " & _
              strTable & " where branchcode = " & BranchID & " and trndate = '" & TrnDate.ToString(SQLDATEFORMAT(), usCulture) & "'"

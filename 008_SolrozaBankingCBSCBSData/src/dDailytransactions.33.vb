@@ -77,8 +77,6 @@ Partial Public Class dDailytransactions
         Dim strMsg As String = "", strCrLf As String
         Dim lintNextnumber As Long, objdRunningNumbers As dRunningNumbers
         Dim blnOfflihOnlineDebitExcempted As Boolean = True
-        Dim lintCardTranType As EnumClass.CardTransProcessTypeEnum
-        Dim lintCardTranLegMode As EnumClass.CardTranLegTypeEnum
         Dim lintCardTransactionType As Integer
         Dim strImpCardNo, strImpCardArn As String
         Dim lstrAcctDesc As String, strImpManual As String, strCardSlipNo As String
@@ -90,7 +88,7 @@ Partial Public Class dDailytransactions
         Dim intTransactionType As Integer
         Dim lstralert As String = ""
         Dim lstrLegNo As String
-        Dim lintTranOrno As Integer, objCTS2010Common As CTS2010Common, lstrMsell_Executive As String
+        Dim lintTranOrno As Integer, lstrMsell_Executive As String
         ' "|" separates the messages collected in ErrorStr.
         strCrLf = "|"
         Try

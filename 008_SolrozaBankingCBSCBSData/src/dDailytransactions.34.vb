@@ -57,7 +57,7 @@ Partial Public Class dDailytransactions
                     cmOrclSP.Parameters.Add("p_Particulars", OracleType.VarChar).Value = .dlyParticulars & ""
                     ' The account type is looked up from the account number, not taken from
                     ' pobjDB.
-                    cmOrclSP.Parameters.Add("p_AcType", OracleType.Number).Value = get_gAccountType(.dlyAcno)
+                    cmOrclSP.Parameters.Add("p_AcType", OracleType.Number).Value = gAccountType(.dlyAcno)
                     cmOrclSP.Parameters.Add("p_LedgerNumber", OracleType.Number).Value = 0
                     cmOrclSP.Parameters.Add("p_ChequeNumber", OracleType.Number).Value = .dlyChequeNo
                     cmOrclSP.Parameters.Add("p_ChequeAlpha", OracleType.VarChar).Value = ""
@@ -178,7 +178,7 @@ Partial Public Class dDailytransactions
                     cmSP.Parameters.Add(GetDBParameter(cmSP, "@Amount", System.Data.DbType.Decimal, .dlyTrnAmount, Data.ParameterDirection.Input))
                     cmSP.Parameters.Add(GetDBParameter(cmSP, "@WorkingBalance", System.Data.DbType.Int16, 0, Data.ParameterDirection.Input))
                     cmSP.Parameters.Add(GetDBParameter(cmSP, "@Particulars", System.Data.DbType.String, .dlyParticulars, Data.ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@AcType", System.Data.DbType.Int16, get_gAccountType(.dlyAcno), Data.ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@AcType", System.Data.DbType.Int16, gAccountType(.dlyAcno), Data.ParameterDirection.Input))
                     cmSP.Parameters.Add(GetDBParameter(cmSP, "@LedgerNumber", System.Data.DbType.Int16, 0, Data.ParameterDirection.Input))
                     ' A cheque number of 0 is sent as NULL on this path, where the Oracle path
                     ' sends 0.

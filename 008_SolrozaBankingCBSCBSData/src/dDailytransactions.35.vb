@@ -60,7 +60,7 @@ Partial Public Class dDailytransactions
                     ' branch is sent as Nothing.
                     cmOracleSP.Parameters.Add("p_Particulars", OracleType.VarChar).Value = .dlyParticulars & ""
                     ' The account type is derived from the account number, not read from pobjDB.
-                    cmOracleSP.Parameters.Add("p_AcType", OracleType.Number).Value = get_gAccountType(.dlyAcno)
+                    cmOracleSP.Parameters.Add("p_AcType", OracleType.Number).Value = gAccountType(.dlyAcno)
                     cmOracleSP.Parameters.Add("p_LedgerNumber", OracleType.Number).Value = 0 'client ledger balances (dlyLedgerNumber) are not maintained
                     cmOracleSP.Parameters.Add("p_ChequeNumber", OracleType.Number).Value = .dlyChequeNo
                     ' The alphabetic cheque part is always sent blank.
@@ -193,7 +193,7 @@ Partial Public Class dDailytransactions
                     cmSP.Parameters.Add(GetDBParameter(cmSP, "@Amount", System.Data.DbType.Decimal, .dlyTrnAmount, ParameterDirection.Input))
                     cmSP.Parameters.Add(GetDBParameter(cmSP, "@WorkingBalance", System.Data.DbType.Int16, 0, ParameterDirection.Input)) 'client banances are not maintained
                     cmSP.Parameters.Add(GetDBParameter(cmSP, "@Particulars", System.Data.DbType.String, .dlyParticulars, ParameterDirection.Input))
-                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@AcType", System.Data.DbType.Int16, get_gAccountType(.dlyAcno), ParameterDirection.Input))
+                    cmSP.Parameters.Add(GetDBParameter(cmSP, "@AcType", System.Data.DbType.Int16, gAccountType(.dlyAcno), ParameterDirection.Input))
                     cmSP.Parameters.Add(GetDBParameter(cmSP, "@LedgerNumber", System.Data.DbType.Int16, 0, ParameterDirection.Input)) 'client ledger balances (dlyLedgerNumber) are not maintained
                     ' A cheque number of 0 means no cheque and is stored as NULL.
                     cmSP.Parameters.Add(GetDBParameter(cmSP, "@ChequeNumber", System.Data.DbType.Int32, IIf(.dlyChequeNo = 0, DBNull.Value, .dlyChequeNo), ParameterDirection.Input))

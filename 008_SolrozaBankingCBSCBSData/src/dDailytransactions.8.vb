@@ -210,7 +210,7 @@ Partial Public Class dDailytransactions
     ''' </summary>
     Public Function MarkDepositAsClosed(ByVal iAcno As Double, ByVal iDepositNumber As Short) As Boolean
         Try
-            Dim lsql As String = "update depositmaster set status = " & DepositStatus.Closed & " where acno = " & iAcno & " and depositnumber = " & iDepositNumber
+            Dim lsql As String = "update depositmaster set status = " & DepositStatusEnum.Closed & " where acno = " & iAcno & " and depositnumber = " & iDepositNumber
             ExecuteQuery(lsql, True, 180)
             Return True
         Catch ex As Exception

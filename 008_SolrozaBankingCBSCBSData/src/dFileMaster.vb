@@ -13,7 +13,7 @@ Public Class dFileMaster
             If sQuery.Trim = "" Then
                 ' FileCode is used only when no query is given. A non-blank sQuery replaces the
                 ' whole select, so FileCode is then ignored.
-                selQuery = Me.dbHelper.GetSelectQuery("filemaster") & " where code = " & FileCode
+                selQuery = dbHelper.GetSelectQuery("filemaster") & " where code = " & FileCode
             Else
                 selQuery = sQuery
             End If
@@ -27,7 +27,7 @@ Public Class dFileMaster
             Dim selQuery As String
             If IsNothing(sQuery) OrElse sQuery.Trim = "" Then
                 ' With no query, every record is returned, sorted by code.
-                selQuery = Me.dbHelper.GetSelectQuery("filemaster") & " order by code"
+                selQuery = dbHelper.GetSelectQuery("filemaster") & " order by code"
             Else
                 selQuery = sQuery
             End If

@@ -289,4 +289,33 @@ Partial Public Class dGLStatisticRep
         End Try
     End Function
 
+    Public Function GetLstFinYr(ByVal DtValue As Object) As String
+        Try
+            If DtValue = "" Then
+                Return ""
+            End If
+            ' Returns the calendar year in which the financial year ends, so 15-Feb-2024 gives
+            ' 2024 and 10-May-2024 gives 2025.
+            If Month(CDate(DtValue)) < 4 Then
+                Return Trim(Str(Year(CDate(DtValue))))
+            End If
+            Return Trim(Str(Year(CDate(DtValue)) + 1))
+        Catch ex As Exception
+            Return ""
+        End Try
+    End Function
+
+    Public Function GetPrvMonthLstDt(ByVal DtValue As Object) As String
+        Try
+            If DtValue = "" Then
+                Return ""
+            End If
+            ' Day 0 of the month is the last day of the month before, so 15-Mar-2024 gives
+            ' 29-Feb-2024.
+            Return Format(DateSerial(Year(CDate(DtValue)), Month(CDate(DtValue)), 0), "dd-MMM-yyyy")
+        Catch ex As Exception
+            Return ""
+        End Try
+    End Function
+
 End Class

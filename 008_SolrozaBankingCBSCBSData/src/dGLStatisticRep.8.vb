@@ -361,7 +361,7 @@ Partial Public Class dGLStatisticRep
                         Else
                             If InStr(k + 1, strFormula, "(") > 0 Then
                                 k = k + 1
-                                AmtLength(k) = InStr(AmtLength(k) - 1, strFormula, "(")
+                                AmtLength(k) = InStr(CInt(AmtLength(k) - 1), strFormula, "(")
                             Else
                                 Exit While
                             End If
@@ -374,7 +374,7 @@ Partial Public Class dGLStatisticRep
                             If k = -1 Then
                                 Exit While
                             Else
-                                ClosingLength(k) = InStr(AmtLength(k), strFormula, ")")
+                                ClosingLength(k) = InStr(CInt(AmtLength(k)), strFormula, ")")
                                 k = k - 1
                             End If
                         End While

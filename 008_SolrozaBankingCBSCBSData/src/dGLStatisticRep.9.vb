@@ -13,8 +13,6 @@ Partial Public Class dGLStatisticRep : Inherits DataCommon
 
 
 #Region "Event(s)"
-    Public Delegate Sub ShowProgressEventHandler(ByVal strMessage As String, ByVal lngValue As Integer)
-    Public Delegate Sub errorHandlerEventHandler(ByRef TmpErr As ErrObject, ByRef FuncName As String, ByRef LineNo As Integer, ByRef trnstatus As Boolean)
 #End Region
 
     ''' <summary>

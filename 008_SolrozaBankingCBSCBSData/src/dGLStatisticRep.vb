@@ -345,7 +345,7 @@ Partial Public Class dGLStatisticRep
 
     Private Sub Class_Initialize_Renamed()
         Dim i As Integer
-        i = DataBaseName
+        i = DBType
     End Sub
 
     Public Sub New()

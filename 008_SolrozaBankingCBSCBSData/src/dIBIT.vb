@@ -2,7 +2,6 @@ Option Strict Off
 Option Explicit On
 
 Imports Solroza.Banking.CBS.Enums
-Imports Solroza.Banking.CBS.Enums
 Imports System.Text
 Imports System.Data.OracleClient
 

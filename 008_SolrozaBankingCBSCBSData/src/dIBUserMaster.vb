@@ -97,8 +97,8 @@ Public Class dIBUserMaster
                        cols(0) = rsTemp.Columns(0)
                        rsTemp.PrimaryKey = cols
                        For i = 0 To rsTemp.Rows.Count - 1
-                           rsTemp.Rows(i).Item("UserId") = oClass.Decrypt3Des(rsTemp.Rows(i).Item("UserId"), Solroza.General.clsFunctions.eSoftware.iCBSSoftware)
-                           rsTemp.Rows(i).Item("UserName") = oClass.Decrypt3Des(rsTemp.Rows(i).Item("UserName"), Solroza.General.clsFunctions.eSoftware.iCBSSoftware)
+                           rsTemp.Rows(i).Item("UserId") = oClass.Decrypt3Des(rsTemp.Rows(i).Item("UserId"), Solroza.General.clsFunctions.eSoftware.swCBS)
+                           rsTemp.Rows(i).Item("UserName") = oClass.Decrypt3Des(rsTemp.Rows(i).Item("UserName"), Solroza.General.clsFunctions.eSoftware.swCBS)
                        Next
                        UpdateDataTable(rsTemp)
                        StrSql = "Select distinct B.Code as BranchCode, B.Name as BranchName, IBA.UserId, " & _

@@ -2,7 +2,6 @@ Imports System.Data.Common
 Imports System.Data.SqlClient
 Imports System.Data.OracleClient
 Imports Solroza.Banking.CBS.Enums
-Imports Solroza.Banking.CBS.Enums
 Imports iCBSData.DataTransform
 Imports Functions.VarConversion
 Imports Functions.ConfigKeyFuncs

@@ -177,7 +177,7 @@ Partial Public Class dIntCalc
             ' urban fixed deposits.
             If pAgClgIntApplyDate = Date.MinValue Then
                 sql.Append(",agclginterestappldate=null")
-            ElseIf getBankNature() = BankNature.UrbanCoOperativeBank _
+            ElseIf getBankNature() = BankNatureEnum.UrbanCooperativeBank _
             And pBasetype = 5 Then ' Fixed Deposit
                 ' Urban co-operative fixed deposits (basetype 5) take the debit apply date,
                 ' not pAgClgIntApplyDate.
@@ -207,7 +207,7 @@ Partial Public Class dIntCalc
             Dim query As String
             'Interest In7 in the Application date in Case Of Urban Banks. is updated
 
-            If getBankNature() = BankNature.UrbanCoOperativeBank Then
+            If getBankNature() = BankNatureEnum.UrbanCooperativeBank Then
                 If pIntOption = 0 Then
                     query = "update accountmaster set interestind7=" & pIntInd7Amt & ",PenalInterestInd7=" & pIntInd7PenalAmt
                 ElseIf pIntOption = 1 Then

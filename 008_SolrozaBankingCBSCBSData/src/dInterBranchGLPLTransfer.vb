@@ -561,7 +561,7 @@ Public Class dInterBranchGLPLTransfer : Inherits DataCommon
                     OraCmd.Parameters.Add("p_Amount", OracleClient.OracleType.Number).Value = .dlyTrnAmount
                     OraCmd.Parameters.Add("p_WorkingBalance", OracleClient.OracleType.Number).Value = 0
                     OraCmd.Parameters.Add("p_Particulars", OracleClient.OracleType.VarChar).Value = .dlyParticulars & ""
-                    OraCmd.Parameters.Add("p_AcType", OracleClient.OracleType.Number).Value = get_gAccountType(.dlyAcno)
+                    OraCmd.Parameters.Add("p_AcType", OracleClient.OracleType.Number).Value = gAccountType(.dlyAcno)
                     OraCmd.Parameters.Add("p_LedgerNumber", OracleClient.OracleType.Number).Value = 0
                     OraCmd.Parameters.Add("p_ChequeNumber", OracleClient.OracleType.Number).Value = .dlyChequeNo
                     OraCmd.Parameters.Add("p_ChequeAlpha", OracleClient.OracleType.VarChar).Value = ""
@@ -684,7 +684,7 @@ Public Class dInterBranchGLPLTransfer : Inherits DataCommon
                     cm.Parameters.Add(GetDBParameter(cm, "@WorkingBalance", System.Data.DbType.Int16, 0, ParameterDirection.Input)) ' => cParam
                     cm.Parameters.Add(GetDBParameter(cm, "@Particulars", System.Data.DbType.String, .dlyParticulars, ParameterDirection.Input)) ' => cParam
 
-                    cm.Parameters.Add(GetDBParameter(cm, "@AcType", System.Data.DbType.Int16, get_gAccountType(.dlyAcno), ParameterDirection.Input)) ' => cParam
+                    cm.Parameters.Add(GetDBParameter(cm, "@AcType", System.Data.DbType.Int16, gAccountType(.dlyAcno), ParameterDirection.Input)) ' => cParam
                     cm.Parameters.Add(GetDBParameter(cm, "@LedgerNumber", System.Data.DbType.Int16, 0, ParameterDirection.Input)) ' => cParam
                     ' A cheque number of zero is sent as DBNull here, while the Oracle path sends
                     ' 0.
