@@ -6947,4 +6947,16 @@ Public Class EnumClass
         TransferDR = 6
     End Enum
 
+    ' Code of a day-end step (dayendprocessmst.code). No caller names a step; the codes are the
+    ' table's, so only the empty value is named here.
+    Public Enum DayEndProcessInd
+        None = 0
+    End Enum
+
+    ' Process whose uploaded files are checked (ProcessType of FileCheckingParameter and
+    ' ValidExtension). No caller names a process; only the empty value is named here.
+    Public Enum UploadProcessType
+        None = 0
+    End Enum
+
 End Class

@@ -3,6 +3,10 @@ Imports Solroza.Banking.CBS.Enums.EnumClass
 Partial Public Class dDailytransactions
     Inherits DataCommon
 
+    ' Voucher types the transfer-batch lists filter on; each name holds its code.
+    Private Const iConst1038Voucher As Integer = 1038
+    Private Const iConst1039Voucher As Integer = 1039
+
     Public Function GetFinalListForSearchCriteria(ByVal pAutoNo As Integer, ByVal pTrnDate As Date, ByVal pBranchCode As Integer, ByVal pWorkingDate As Date, ByVal pOldSearchInd As Short, ByVal pOldSearchValue As String, ByVal pSearchInd As Short, ByVal pSearchValue As String, Optional ByRef pCurrencyCode As String = "") As DataTable
         Dim strSQL As String = ""
         Dim strSQLWhereClause As String = ""

@@ -19,7 +19,7 @@ Public Class dFileUploadValidationControl
     Private IsDuplicate As Boolean = False
     Private IsProcessed As Boolean = False
     Private strArchivePath As String = ""
-    Public Function ValidateUploadFile(ByVal pProcessType As EnumClass.ProcessType, ByVal pPostedFile As Byte(), ByVal pPassingLevel As Integer,
+    Public Function ValidateUploadFile(ByVal pProcessType As EnumClass.UploadProcessType, ByVal pPostedFile As Byte(), ByVal pPassingLevel As Integer,
                                        ByVal pUserId As Integer, ByVal pIpAddress As String, ByVal pAppServerName As String, ByRef pResutCode As EnumClass.FileControlResultCode, ByVal pRefNo As String, ByVal pFileName As String, ByVal pViewerPath As String) As Boolean
         Dim strSQL As String = ""
         Dim dt As New DataTable
@@ -152,7 +152,7 @@ Public Class dFileUploadValidationControl
 
         End Try
     End Function
-    Private Sub InsertFileControlHistory(ByVal pFileName As String, ByVal pFileHash As String, ByVal pProcessType As EnumClass.ProcessType,
+    Private Sub InsertFileControlHistory(ByVal pFileName As String, ByVal pFileHash As String, ByVal pProcessType As EnumClass.UploadProcessType,
                                          ByVal pArchivalPath As String, ByVal pPassingLevel As Integer, ByVal pUserId As Integer, ByVal pIpAddress As String, ByVal pAppServerName As String, ByVal pFileControlRealseCode As EnumClass.FileControlResultCode, ByVal pRefNo As String)
         Dim strSQL As String = ""
         Try

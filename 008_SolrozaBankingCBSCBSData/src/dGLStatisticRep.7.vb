@@ -390,5 +390,30 @@ ErrLabel:
         End Try
     End Function
 
+    ''' <summary>
+    ''' Rounding difference for an adjustment line: the strAmtFld amount of line pALMNo1 less that
+    ''' of line pALMNo2 in the report's temporary table, for the report date and the branch
+    ''' condition WhereCond. Any failure returns False.
+    ''' </summary>
+    Private Function GetRndDiff(ByRef pDiff As Double, ByVal pALMNo1 As Object, ByVal pALMNo2 As Object, ByVal strAmtFld As String, _
+        ByVal mReportNo As String, ByVal mDt As Object, ByVal WhereCond As String) As Boolean
+        Dim cmd As Common.DbCommand = Nothing
+        Try
+            Dim p As String = IIf(DBType = EnumClass.DataBaseTypeEnum.ORACLE, ":", "@")
+            cmd = GetDataCommand("SELECT SUM(CASE WHEN ALMNO=" & p & "ALM1 THEN " & strAmtFld & " ELSE 0 END)-SUM(CASE WHEN ALMNO=" & p & "ALM2 THEN " & strAmtFld & " ELSE 0 END) FROM " & strVTmpTable & _
+                                 " WHERE REPNO=" & p & "REPNO AND REPDATE=" & p & "REPDATE AND " & WhereCond)
+            cmd.Parameters.Add(GetDBParameter(cmd, p & "ALM1", System.Data.DbType.Double, Val(pALMNo1)))
+            cmd.Parameters.Add(GetDBParameter(cmd, p & "ALM2", System.Data.DbType.Double, Val(pALMNo2)))
+            cmd.Parameters.Add(GetDBParameter(cmd, p & "REPNO", System.Data.DbType.Double, Val(mReportNo)))
+            cmd.Parameters.Add(GetDBParameter(cmd, p & "REPDATE", System.Data.DbType.String, Format(mDt, "YYYYMMDD")))
+            pDiff = Val(cmd.ExecuteScalar() & "")
+            Return True
+        Catch ex As Exception
+            Return False
+        Finally
+            If cmd IsNot Nothing Then cmd.Dispose()
+            cnClose()
+        End Try
+    End Function
 
 End Class
