@@ -261,6 +261,7 @@ Public Class EnumClass
         SuitFile
         Decree
         NPA
+        PartDormant
     End Enum
 
     Public Enum AccountTypeEnum
@@ -373,6 +374,11 @@ Public Class EnumClass
         InternetTransferToRegisteredBenepaidToBanks
         InternetTransferToRegisteredBenepaidToOthers
         InternetTransferToRegisteredBenepaidToInsurance
+        LoanOverdue
+        LoanMaturity
+        ACCOUNTOPENED
+        ScheduleInstructionnotExecuted
+        LetterofCreditexpirydate
     End Enum
 
     Public Enum AlertTypesEnum
@@ -741,6 +747,7 @@ Public Class EnumClass
         Expenditure
         Liability
         Income
+        Trading
     End Enum
 
     Public Enum BankCrLineStatusEnum
@@ -840,6 +847,12 @@ Public Class EnumClass
         SCB1
         NonScheduledBanks
         CreditCoOperativeSociety
+        TalleVex
+        FennoMex
+        CyvaZa
+        CydeNex
+        Overseas
+        NonScheduledUCB
     End Enum
 
     Public Enum BankNatureEnum
@@ -1078,6 +1091,21 @@ Public Class EnumClass
         FENMELIO
         [Private]
         RBI_CBS
+        IslamicBank
+        TortezaCentralCoOpBank
+        JuspayPayGate
+        enmBankNature_BranchBanking
+        Islamic_Afghani
+        IBA
+        British
+        Islamic_Dinar
+        Islamic_Rupee
+        ES
+        PRIRIBEX
+        SELRETOR
+        Bank_ZoneOffice
+        Cooperative_Specified_Bank
+        Deposit_Taking_Banking
     End Enum
 
     Public Enum BankNatureLDB
@@ -1132,6 +1160,8 @@ Public Class EnumClass
         FOutstation
         FLocal
         FClearing
+        Outward
+        Purchased
     End Enum
 
     Public Enum BaseType
@@ -1145,6 +1175,7 @@ Public Class EnumClass
         Employee
         Split
         Assets
+        SOCIETYAC
     End Enum
 
     Public Enum BaseTypeEnum
@@ -1271,6 +1302,8 @@ Public Class EnumClass
         Saving
         Current
         DemandLoan
+        S_GODOWN
+        INVENTORY
     End Enum
 
     Public Enum BCPOStatusEnum
@@ -1384,6 +1417,20 @@ Public Class EnumClass
         iICCCOntrol
     End Enum
 
+    Public Enum BILLSCTRLTYPE
+        OCC
+        OBC
+        LCP
+        ICC
+        IBC
+        CollectionCharges
+        DemandBillRemittance
+        COMM
+        DD
+        MT
+        HomeCurrChequeRemittance
+    End Enum
+
     Public Enum BookingClgTrnOption
         CMSTrn
         [Return]
@@ -1469,6 +1516,7 @@ Public Class EnumClass
 
     Public Enum BranchConst
         ALLBRANCHES
+        SuperControllerBranch
     End Enum
 
     Public Enum BranchMastTokenTypesEnum
@@ -1514,6 +1562,50 @@ Public Class EnumClass
     Public Enum ButtonMode
         btnFind
         btnAdd
+    End Enum
+
+    ' Enums that 008 callers (files c, da..dc, issue 7) use and no file held.
+    Public Enum CollTrnStatus
+        Postive
+    End Enum
+
+    Public Enum CollTrnType
+        Cash
+        Clearing
+        Transfer
+        OCC
+    End Enum
+
+    Public Enum CustomerCategory
+        General
+        Staff
+        SeniorCitizen
+        All
+        WithOutStaffandSC
+    End Enum
+
+    Public Enum enProductIntegration
+        IBS
+    End Enum
+
+    Public Enum Priority
+        Low
+    End Enum
+
+    Public Enum TranType
+        CrVoucher
+        DrVoucher
+        DrBCVoucher
+        DepositTrn
+        TransferTrn
+        ValidTrn
+        TransferFromCashier
+        AccountDebited
+        AccountCredited
+    End Enum
+
+    Public Enum UserDeptWiseAutho
+        UsedFor
     End Enum
 
     Public Enum CardProdStatusEnum
@@ -2364,6 +2456,7 @@ Public Class EnumClass
         OBDC
         Remittance
         ICCandIBC
+        All
     End Enum
 
     Public Enum enChqStationaryType
@@ -2731,6 +2824,7 @@ Public Class EnumClass
 
     Public Enum EnumOperationMode
         Singly
+        SingleOrAnyOne
     End Enum
 
     Public Enum EnumPenalIntCalcProcess
@@ -2770,11 +2864,14 @@ Public Class EnumClass
         OBC_REGISTER_BOOK_RECEIPT
         OBC_REGISTER_BOOK_REALISE
         OBC_BOOK_REGISTER
+        rptDcbStatment
     End Enum
 
     Public Enum enumReportName
         BranchWiseDABandCashOnHand
         DailyDepositPositionBMA
+        Rpt_RemDDDUpReg
+        Rpt_RemDDCanReg
     End Enum
 
     Public Enum EnumSignatoriesProcess
@@ -2784,6 +2881,8 @@ Public Class EnumClass
     Public Enum enumStatus
         statusDeleted
         statusGood
+        CBS_STATUS_PENDING_TO_MAJOR
+        CBS_STATUS_IRREGULAR
     End Enum
 
     Public Enum EnumTDInterestReference
@@ -3071,6 +3170,7 @@ Public Class EnumClass
         pnAccountPayableGL
         GLPayable
         GLReceivalbe
+        ReceiptPayment
     End Enum
 
     Public Enum GLRPSELECTTYPE
@@ -3160,6 +3260,7 @@ Public Class EnumClass
         BalBookGrpSubGrp
         StatmentListMultiBalGroupNPA
         saccountbalshort
+        AccountRiskCategorySummaryReport
     End Enum
 
     Public Enum ICCRemittanceOperationType
@@ -4079,6 +4180,7 @@ Public Class EnumClass
     Public Enum ProgIdEnum
         prgidDDIssueRegChennai
         prgidddissueregister
+        EVBEFENLedgerStatement
     End Enum
 
     Public Enum QueryType
@@ -4300,6 +4402,7 @@ Public Class EnumClass
         rTrialBalSummaryWithOutOpening
         rTrialBalanceNepalWithOutOpening
         rTrialBalWithOutOpening
+        UnClaimedDepositForRBI
     End Enum
 
     Public Enum ReportId
@@ -4356,6 +4459,11 @@ Public Class EnumClass
         PeldavoLoanStatementReport
         FDLedgerForPeldavo
         GLPLTransReport
+        ALMFDRATEAMOUNTHOA
+        ALMFDRATEAMOUNTSCH4
+        RPTMNGNDTRAN
+        iCBS_MngDayEnd4GrandTotal
+        rptBranchWiseSplDep
     End Enum
 
     Public Enum ReportOption
@@ -4374,6 +4482,9 @@ Public Class EnumClass
         HTML
         EXcel
         NormalBS
+        Horizontal
+        Landscape
+        rptSummary
     End Enum
 
     Public Enum ReversalTypeEnum
@@ -4573,6 +4684,8 @@ Public Class EnumClass
         eRptFileOption_Text
         CrystalWebReport
         rftCrystal
+        ENGLISHREPORT
+        RPF
     End Enum
 
     Public Enum RTGSMessageType
@@ -5835,6 +5948,8 @@ Public Class EnumClass
 
     Public Enum TranStatusEnum
         PayOrder
+        Cleared
+        Pending
     End Enum
 
     Public Enum TransTypeEnum
@@ -5956,6 +6071,10 @@ Public Class EnumClass
 
     Public Enum TypeOfProductEnum
         InsuranceAc
+        Current
+        Loan
+        Saving
+        TermDeposit
     End Enum
 
     Public Enum UserAuthoEnum
@@ -6001,6 +6120,12 @@ Public Class EnumClass
         ATM
         CardTrn
         CI
+        AuthKey
+        Bill
+        CashIn
+        Clearing
+        Transfer
+        TransferAccountingEntry
     End Enum
 
     Public Enum VoucherTakingModule
@@ -6030,6 +6155,17 @@ Public Class EnumClass
         Debit
         AccountClosed
         CVT
+        Computerised
+        Manual
+        Corporate
+        GVoucher
+        Voucher
+        JournalCredit
+        TransferCredit
+        TransferDebit
+        RecordedInt
+        PayChq
+        InterestAccrued
     End Enum
 
     Public Enum VoucherTypesEnum
@@ -6840,6 +6976,10 @@ Public Class EnumClass
         TellerClosingCashTfr
         VchType_ContraCash
         pwdCashTrn
+        TransactionRestrictedForNPAManualBatch
+        Cheque
+        ClgOutward_Outwd
+        iVT_ReleaseVoucher
     End Enum
 
     Public Enum WanConnectionEnum
@@ -6957,6 +7097,712 @@ Public Class EnumClass
     ' ValidExtension). No caller names a process; only the empty value is named here.
     Public Enum UploadProcessType
         None = 0
+    Public Enum BillKind
+        OwnBranch
+        OtherBranch
+        OtherInstitute
+        AgentBranch
+    End Enum
+
+    Public Enum eAccountType
+        ACCOUNT_TYPE_CASHCREDIT
+        ACCOUNT_TYPE_LOANS
+        Cash
+        Deposit
+        DepositLoans
+        DepositsScheme
+        FDAccounts
+        Guarantee
+        ID_CC_ACCOUNT
+        ID_LOAN_ACCOUNT
+        Loan
+        Loans
+        Locker
+        RecurringAccount
+        SBAccounts
+        Saving
+        TermDeposit
+        eCurrentAndSavings
+        eDeposits
+        eGLPL
+        eLoans
+        eLocker
+        ePayorder
+    End Enum
+
+    Public Enum eDepositOption
+        ExtensionOnly
+        DepDateChange
+        AcNoChange
+    End Enum
+
+    Public Enum eFixedDepositOptionType
+        IntReversal
+        RateChange
+        RenewalRequest
+    End Enum
+
+    Public Enum enumLineType
+        enmLineType_SingleLine
+        enmLineType_Total2
+        enmLineType_Total3
+    End Enum
+
+    Public Enum EnumTransactionReasonCode
+        CBS_TRANS_REASON_CODE_INOP_AC_ACTIVET
+        CBS_TRANS_REASON_CODE_DORMANT_AC_ACTIVET
+    End Enum
+
+    Public Enum ern_Such_Line_Type
+        Next_Line
+        Page_Break
+        Page_End
+    End Enum
+
+    Public Enum GLBalanceSheetType
+        AssetOrExpense = 1
+        LiabilityOrIncome = 2
+    End Enum
+
+    Public Enum PatternTypeEnum
+        TDS
+    End Enum
+
+    Public Enum PrintVouEnum
+        Printed = 1
+    End Enum
+
+    Public Enum RemitBrParameterEnum
+        Printing
+    End Enum
+
+    Public Enum UserDeptWiseAuth
+        EnableDeptWiseAuth = 1
+    ' Report numbers and options named by the 008 report classes (issue 11).
+    End Enum
+
+    Public Enum EnumTrnScroll
+        Transfer
+        BranchWise
+    End Enum
+
+    Public Enum BorrorAdv
+        AdvanceAccounts
+        BorrowingAccounts
+    End Enum
+
+    Public Enum CardRequestStatus
+        Embossing
+        ISOResponsed
+    End Enum
+
+
+    Public Enum EnIbcStatus
+        IBCModified
+        IBCBookSupAuth
+        IBCChqReceived
+        IBCChqRealised
+        IBCChqReturned
+        IBCChqRemitted
+        IBCChqRemitAuth
+        IBCReturned
+        IBCReturnAuth
+        IBCAccepted
+    End Enum
+
+    Public Enum enumPinTypes
+        TrnPin
+        TrnPin2
+        MobBankPin
+        MobTrnPin1
+        MobTrnPin2
+    End Enum
+
+    Public Enum enuVoucherType
+        VchInterestCredit
+        VchPenalInterest
+        VchTermAcDebitInterest
+        VchInterestRealisation
+        InterestType
+    End Enum
+
+    Public Enum eAuthorised
+        Pending
+        notAuthorised
+        Authorised
+        correction
+        closingAuthorisation
+    End Enum
+
+    Public Enum BCPOStatus
+        Remitted
+        Paid
+        Stop_Payment
+        Duplicate_Issued
+        Revalidated
+    End Enum
+
+    Public Enum EnumAuthorisationStatus
+        Auth_Reversed
+        Auth_Modify
+        Auth_Authorised
+        UnAuthorised
+    End Enum
+
+    Public Enum ChequeStatus
+        Paid
+        Cleared
+        Lost
+        Unpaid
+    End Enum
+
+    Public Enum TypeOfAccount
+        LoanAccount
+        OperativeAccount
+        SBAccount
+        Receipts_Payments
+        TTAccount
+    End Enum
+
+    Public Enum OBCBaseType
+        InwBaseType
+        BaseType
+        BuyerBaseType
+        OBCParty
+    End Enum
+
+    Public Enum DBTrnTypeEnum
+        Debit_PayableAccount
+        Trsf_From_Party_Ac
+        Receipt_By_Cash
+    End Enum
+
+    Public Enum ProvisionBase
+        Interest
+        UnSecurity
+        Principal
+    End Enum
+
+    Public Enum EnumProvisionType
+        ProvisionOnInterest
+        ProvisionOnSecured
+        ProvisionOnUnsecured
+    End Enum
+
+    Public Enum EnOCCStatus
+        Returned
+        Closed
+        Lost
+    End Enum
+
+    Public Enum OBCStatus
+        OBCStatusTranferred
+        OBCStatusRealised
+        OBCStatusClosed
+    End Enum
+
+    Public Enum iBase
+        enuICC
+        enuIBC
+    End Enum
+
+    Public Enum GetTransType
+        Interest_Debit_Applied
+        Transfer_to_Applied_Accounts
+    End Enum
+
+    Public Enum enuTrnType
+        TrnTypeInterestApply
+        TrnTypeContra
+    End Enum
+
+    Public Enum AccountTrnTypeEnum
+        Accumulated
+        Interest
+    End Enum
+
+    Public Enum EnumAuthorise
+        Authorised
+        NotAuthorised
+    End Enum
+
+    Public Enum EnumAcInfo
+        Open
+        Allocated
+    End Enum
+
+    Public Enum NPAReason
+        EffectiveDateOfAcquiNPAAcSoldOn
+        DailyBasis
+    End Enum
+
+    Public Enum Boolean_Dr_Cr
+        CR
+        DR
+    End Enum
+
+    Public Enum DrInterestIndicator
+        ComputeInterestOnPerfectAssets
+        DoNotComputeInterest
+    End Enum
+
+    Public Enum NPANature
+        NPAInterestProvision
+        NPAPrincipalProvision
+    End Enum
+
+    Public Enum AccountType
+        AdvancesAc
+        LoanAccount
+    End Enum
+
+    Public Enum EnumNPACode
+        NPA1
+        NPA2
+    End Enum
+
+    Public Enum TrnTypes
+        AmortiseInterestWithChargeCutting
+        OCCDiffInterest
+        Transfer
+        NewLoanLedgerfees
+    End Enum
+
+    Public Enum eValidationMode
+        WithKey
+        ForDelete
+    End Enum
+
+
+    Public Enum OCCOBCBaseType
+        OCCOBCBaseType_SightBills
+        OCCOBCBaseType_BillsForDiscount
+    End Enum
+
+    Public Enum enOBCAccounts
+        OBCAccountsBillPurchase
+        OBCAccountsBillDiscount
+    End Enum
+
+    Public Enum EnOBCDrCr
+        DE
+        CI
+    End Enum
+
+    Public Enum SpaceEnum
+        OBC
+        CHN
+    End Enum
+
+    Public Enum enumBaseType
+        BasePOD
+        BaseTermDeposit
+    End Enum
+
+    Public Enum TransType
+        Contra
+        PurchaseOfDemandDraft
+        TransferWithdraw
+    End Enum
+
+    Public Enum enumUserTypes
+        IBBank
+    End Enum
+
+    Public Enum enumEBankAvailability
+        Allowed
+    End Enum
+
+    Public Enum TransactionNature
+        Credit
+    End Enum
+
+    Public Enum enuTransactionType
+        AutoJV
+    End Enum
+
+    Public Enum LimitProcessAgainst
+        Securityline
+    End Enum
+
+    Public Enum enumBaseRBI
+        Clean
+    End Enum
+
+    Public Enum eStatus
+        Closed
+    End Enum
+
+    Public Enum eAccountInspectionType
+        PendingForInspection
+    End Enum
+
+    Public Enum BaseTypes
+        Savings
+        Current
+        Minor
+        OverDraftCash
+        CC
+        BankGuarantee
+        Loans
+        DailyDeposits
+        Customer
+        GLPL
+        Loan
+    End Enum
+
+    Public Enum TableNames
+        LoanRebate
+    End Enum
+
+    Public Enum VoucherNumbers
+        LoanRebate
+    End Enum
+
+    Public Enum eAccountBaseType
+        eInventoryBaseType
+        eDepositBaseType
+        Loan
+    End Enum
+
+    Public Enum InterestCalcType
+        FD
+    End Enum
+
+    Public Enum InterestPaymentRestFD
+        Monthly
+    End Enum
+
+    Public Enum EnumInstrumentType
+        DailyTransactions
+    End Enum
+
+    Public Enum EnumDataUpdate
+        Insert_
+    End Enum
+
+    Public Enum EnumProcess
+        Completed
+    End Enum
+
+    Public Enum Boolean_Int
+        [True]
+    End Enum
+
+    Public Enum EnumIntIndicator
+        DOTRENDATE_INTJV
+    End Enum
+
+    Public Enum TrnTypeGroup
+        BillsType
+    End Enum
+
+    Public Enum PostingModule
+        OCC
+    End Enum
+
+    Public Enum eGeneralStatus
+        Closed
+    End Enum
+
+
+    Public Enum eBaseTypes
+        BT_CURACC
+        BT_DEPOSIT
+        btGlobal
+        btLoan
+        btOperative
+        btTermDeposit
+    End Enum
+
+    Public Enum ACStatus
+        gconAcStaDebitConditions
+    End Enum
+
+    Public Enum ACReports
+        rptLoanAcLienCRAR
+        rptMonthlyDemandCollection
+        rptCompromiseLoanDetails
+    End Enum
+
+    Public Enum CReportIndex
+        SqlQueryList
+        NPA_Slab_Wise
+        LoanOverDue
+    End Enum
+
+    Public Enum CallingProjectCode
+        Rep9022
+    End Enum
+
+    Public Enum CommonReportCode
+        PeriodWiseDeposit
+        GetFreezeAccounts
+        GetFreezeCustomerList
+    End Enum
+
+    Public Enum CtrlRepPlus
+        ControlFormReg
+        VELTAZOSalaryReport
+        KGBSCSTFarmersReport
+    End Enum
+
+    Public Enum ENReportList
+        INTERESTACCCRUEDREPORT
+        InsurancePremiumDetailReport
+        InsurancePremiumSummaryReport
+        InterBankBorrowingReport
+        RatioAnalysisReport
+    End Enum
+
+    Public Enum ERP
+        DailyDepositCheckList
+        DailyDepositGrScrolls
+        DailyDepositColIndFullRegister
+        DailyDepositActuals
+        DailyDepositDefaulters
+        AgentWiseCollection
+        DailyDepositBalanceBook
+        DailyDepositGrScrollsCollind
+        BalanceConfirmation
+    End Enum
+
+    Public Enum EnumReportList
+        AdvanceInspectionSecDueList
+        SecurityDueRegister
+    End Enum
+
+    Public Enum RemitRegister
+        ALL_Register
+    End Enum
+
+    Public Enum RemitTrntype
+        DD_CANCEL
+        DD_REVALIDATE
+    End Enum
+
+    Public Enum Report
+        UserLevelRegister
+        BranchStatus
+        MobileBakingAlert
+    End Enum
+
+    Public Enum ReportCode
+        GetMaxDebitBal
+        GetPartyStatementDatewise
+        TransactionCheckList
+        GetBackUpDetails
+        GetClgBankwiseTotalData
+        GetClgBankwiseListingData
+        GetControllingBranchData
+    End Enum
+
+    Public Enum ReportList
+        Trial_Balance_With_PL
+        TrialBalanceIndex_Landscape
+        Trial_Balance_Landscape
+        Trial_Balance
+        Trial_Balance_Indexed
+        Supplementary
+        SurityForLoanReport
+    End Enum
+
+    Public Enum ReportName
+        RepCashDeno_With
+        RepCashDenoVault
+        RepCashDeno_Without
+        RepCashDeno_Without_Vault
+        Cash_PaidSummary
+        Cash_Paid
+        Cash_PaidVault
+    End Enum
+
+    Public Enum ReportNos
+        rpt_GetLoanSecurityRegister
+        rpt_AdvanceLoanTurnOverReport
+    End Enum
+
+    Public Enum ReportOnScreenApproach
+        AcssTransactionReport
+        ChangeHistoryDayEndReport
+    End Enum
+
+    Public Enum ReportVchType
+        ECSByDate
+        ECSBranchWise
+        ECSMonthlyNBranchwise
+        ECSRejectionSummary
+    End Enum
+
+    Public Enum Reports
+        SecurityWiseReport
+        SecurityWiseReportSumm
+        DemandCollection
+        DemandCollection2
+        DCRRegister
+        DCRRegister2
+        DCRRegister3
+        DCRRegister4
+    End Enum
+
+    Public Enum ReportsIC
+        LoanDisbursed
+        GoldPurchase
+    End Enum
+
+    Public Enum SBRegister
+        CurrencyRate
+        CPCSRReg
+        CPCSRegDateWise
+        CapitalIssue
+        CalpitalBidderReport
+    End Enum
+
+    Public Enum ScheduleTypes
+        ScheduleTypeWise
+    End Enum
+
+    Public Enum TypeOfAppCall
+        Today_s_Call
+        Old_Call
+        Both_Call
+    End Enum
+
+    Public Enum VSForReports
+        CustomerGrpWise
+        bTaxDeductedSummary
+        bTDSPartySummary
+        ChequeBkStockReg
+        ChkBkDespatch
+        NonBankingPayReg
+        mSupplierReg
+    End Enum
+
+    Public Enum ePrintAndReportList
+        LCTR
+        LCTRSummery
+        StatEmailDet
+        EmailStatSummery
+        BranchWiseClearingView
+    End Enum
+
+    Public Enum eReportNames
+        BorrAcLedgerSt
+        EVBEFENDailyPos
+        EVBEFENBorLoanRepaymentSche
+        BorrLoanRepayScheDetail
+        EVBEFENLoanRepaymentSche
+        LoanRepaymentSCheduleEVBEFENDetail
+    End Enum
+
+    Public Enum enumRptName
+        RptFLDSIQPat
+        RptITRatePat
+        RptTDRatePat
+        RptCrREC
+        RptTaxPatt
+        VATPattern
+        RptHoCashPos
+    End Enum
+
+    Public Enum rptFiles
+        GetCustNoChangeHistoryReport
+    End Enum
+
+    Public Enum REFERENCE_MODULE_CODE
+        CLUB_REPORT
+        SecRegPrintSecAcTypeWiseClubSumm
+        SecurityRegister17
+        SecurityRegister17Sum
+        SecurityRegister5
+    End Enum
+
+    Public Enum REPORT_HEADER
+        InTroDucerWise
+        OutWardClearingVoucher
+    End Enum
+
+    Public Enum CRPTID
+        RD_PERIODWISEDEPOSIT
+        RD_DCBCOMPONENTWISE
+        RW_PRODUCT
+    End Enum
+
+    Public Enum enumReports
+        Rep_CreditAdvice
+        Rep_SlipBookingData
+        Rep_MofGlobalchqReport
+        CashierwiseSummaryScroll
+        REJECTION_REASON_REPORT
+        RETIRE_EMPLOYEE_AC_LIST
+        NewAccountOpeningHD
+        Customer_Document
+        SeniorCitizen_Reg
+        ForwardBooking_Reg
+        OffLine_Limit_Entry
+        Clearing_Banks
+        Clearing_Branches
+        HO_Clearing_Banks
+        HoExtract
+        RptALMFdPeriodAmt
+        ID_LOAN_ACCOUNT
+        ID_CC_ACCOUNT
+        eLoans
+        eCurrentAndSavings
+        ePayorder
+        Saving
+        eGLPL
+        eDeposits
+        eLocker
+        ACCOUNT_TYPE_CASHCREDIT
+        ACCOUNT_TYPE_LOANS
+    End Enum
+
+    Public Enum DataTransferFromClass
+        FromOtherClass
+    End Enum
+
+    Public Enum iPay
+        ddOnPressrdPay
+    End Enum
+
+    Public Enum IncomeLekageCategory
+        ChargesSaved
+    End Enum
+
+    Public Enum OBCAuthoType
+        OBCAuthoType_Supervised
+    End Enum
+
+    Public Enum ChannelEnum
+        Normal
+    End Enum
+
+    Public Enum VouEnum
+        OBC_VCH_CLEAR
+    End Enum
+
+    Public Enum InstrumentType
+        SystemGenerated
+    End Enum
+
+    Public Enum enumModId
+        Occ
+    End Enum
+
+    Public Enum enumBankNatureCode
+        BankNatureCode
+    End Enum
+
+    Public Enum BillType
+        OutStandingType
     End Enum
 
 End Class
+
+''' <summary>
+''' The database a data class sends a statement to (IBB: the inter-bank club database of TrnNetClub).
+''' </summary>
+Public Enum Database
+    IBB
+End Enum
