@@ -7097,6 +7097,8 @@ Public Class EnumClass
     ' ValidExtension). No caller names a process; only the empty value is named here.
     Public Enum UploadProcessType
         None = 0
+    End Enum
+
     Public Enum BillKind
         OwnBranch
         OtherBranch
