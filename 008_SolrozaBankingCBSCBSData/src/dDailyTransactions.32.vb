@@ -39,7 +39,7 @@ Partial Public Class dDailytransactions
             ' exceeds the Integer range, before any transaction exists.
             If pobjDB.dlyTDBatchNo = 0 Then
                 Dim lobjRun As New dRunningNumbers
-                lngTDBatchNo = lobjRun.NextNumber(RunningNumbersEnum.TDBatchNumber)
+                lngTDBatchNo = CLng(lobjRun.NextNumber(RunningNumbersEnum.TDBatchNumber))
                 pobjDB.dlyTDBatchNo = CInt(lngTDBatchNo)
                 lobjRun = Nothing
             End If
