@@ -61,7 +61,7 @@ Public Class dPartyStatement
         MyBase.New()
         ' The SQL parser needs the database kind before any query text is built.
         SqP.RDBMSType = DBaseName
-        Dim objClsNewHeader As New Solroza.General.NewHeader(NewHeader.Products.WT, AppDomain.CurrentDomain.BaseDirectory)
+        Dim objClsNewHeader As New Solroza.General.NewHeader(Solroza.General.NewHeader.Products.WT, AppDomain.CurrentDomain.BaseDirectory)
         gBankName = objClsNewHeader.ClientName1
         gBranchState = objClsNewHeader.State
         gBranchCity = objClsNewHeader.City
@@ -77,7 +77,7 @@ Public Class dPartyStatement
     Public Sub New(ByVal strBranchName As String, ByVal strBranchCity As String, ByVal strBranchState As String)
         MyBase.New()
         SqP.RDBMSType = DBaseName
-        Dim objClsNewHeader As New Solroza.General.NewHeader(NewHeader.Products.WT, AppDomain.CurrentDomain.BaseDirectory)
+        Dim objClsNewHeader As New Solroza.General.NewHeader(Solroza.General.NewHeader.Products.WT, AppDomain.CurrentDomain.BaseDirectory)
         gBankName = objClsNewHeader.ClientName1
         gBranchState = strBranchState
         gBranchCity = strBranchCity
