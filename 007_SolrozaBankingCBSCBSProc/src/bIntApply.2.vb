@@ -11,7 +11,7 @@ Partial Public Class bIntApply
     Public Function fBrAcTypeWise(ByVal pFromAcType As Integer, ByVal pToAcType As Integer, Optional ByVal pCurrencyCode As String = "", Optional ByVal blnCallFromDayBeginForLoanInt As Boolean = False, Optional ByVal pWorkingDate As DateTime = #12:00:00 AM#, Optional ByVal pLastWorkDate As DateTime = #12:00:00 AM#)
         Dim strMsg As String = ""
         Try
-            Dim bankNature As BankNatureEnum = basConst.GetBankNature()
+            Dim bankNature As BankNatureEnum = getBankNature()
             Dim pDateTime As DateTime
             Dim BatchNumber As Integer
             Dim strTODMsg As String
@@ -98,9 +98,9 @@ Partial Public Class bIntApply
 
                 ' DoEvents keeps the form responsive and lets InfoMsg handlers repaint during
                 ' long runs.
-                Application.DoEvents()
-                Application.DoEvents()
-                Application.DoEvents()
+                System.Windows.Forms.Application.DoEvents()
+                System.Windows.Forms.Application.DoEvents()
+                System.Windows.Forms.Application.DoEvents()
                 Dim iPremature As Int16
                 iPremature = Val(drAcType("PrematureAllow") & "")
 
@@ -452,9 +452,9 @@ ContinueLoan:
                 ' The next pair reads TDBatchNumber only from an objDailyTrans set again after
                 ' this point.
                 objDailyTrans = Nothing
-                Application.DoEvents()
-                Application.DoEvents()
-                Application.DoEvents()
+                System.Windows.Forms.Application.DoEvents()
+                System.Windows.Forms.Application.DoEvents()
+                System.Windows.Forms.Application.DoEvents()
             Next
             ' The application date is updated once for the whole account range, after every
             ' pair is done.
