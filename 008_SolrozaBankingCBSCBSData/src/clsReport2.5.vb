@@ -4,6 +4,10 @@ Imports Solroza.Banking.CBS.Enums.EnumClass
 
 Partial Public Class ClsReport2
     Inherits clsCommon
+    ' Instrument types of the remittance registers (mopttype): draft, mail transfer, telegraphic transfer.
+    Private Const rddraft As Short = 1
+    Private Const rdMT As Short = 2
+    Private Const rdtt As Short = 3
 
     ''' <summary>
     ''' Returns Nothing in three cases: when mregistertype is 0, when the report file cannot be
