@@ -61,7 +61,7 @@ Partial Public Class ClsReport1
             Dim OpenAccountBalance As Decimal = 0
             Dim oClsBanks As New dBankParameters
             Dim strCultureName As String = ""
-            Dim ci As Globalization.CultureInfo
+            Dim ci As System.Globalization.CultureInfo
             ci = Threading.Thread.CurrentThread.CurrentUICulture
             strCultureName = ci.TextInfo.CultureName
             Dim strSelect As String = ""
@@ -519,10 +519,10 @@ Partial Public Class ClsReport1
         For Each strItem As String In strValues.Split(","c)
             Dim intValue As Integer
             ' The invariant culture keeps parsing independent of the user's UI culture.
-            If Not Integer.TryParse(strItem.Trim(), Globalization.NumberStyles.Integer, Globalization.CultureInfo.InvariantCulture, intValue) Then
+            If Not Integer.TryParse(strItem.Trim(), System.Globalization.NumberStyles.Integer, System.Globalization.CultureInfo.InvariantCulture, intValue) Then
                 Throw New ArgumentException("Invalid base type list.", "strValues")
             End If
-            lstValues.Add(intValue.ToString(Globalization.CultureInfo.InvariantCulture))
+            lstValues.Add(intValue.ToString(System.Globalization.CultureInfo.InvariantCulture))
         Next
         Return String.Join(",", lstValues.ToArray())
     End Function

@@ -5,7 +5,6 @@ Imports System.Data
 Imports System.Data.OracleClient
 Imports Solroza.Banking.CBS.Enums
 Imports System
-Imports Solroza.Banking.CBS.Enums
 
 Partial Public Class ClsReport1
     Inherits clsCommon

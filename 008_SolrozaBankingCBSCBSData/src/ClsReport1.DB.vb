@@ -7,12 +7,10 @@ Imports System.Math
 Imports CrystalDecisions.CrystalReports.Engine
 Imports VB = Microsoft.VisualBasic
 Imports System.EventArgs
-Imports System.EventHandler
 Imports Solroza.Banking.CBS.Enums
 Imports System.Data.SqlClient
 Imports System.Data.Common
 Imports System.Data.DataTable
-Imports Solroza.Banking.CBS.Enums
 Imports System.Transactions
 Imports CrystalDecisions.CrystalReports
 

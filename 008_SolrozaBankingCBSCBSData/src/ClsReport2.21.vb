@@ -36,7 +36,7 @@ Partial Public Class ClsReport2
 
         Try
             GetLimitWise = Nothing
-            If basGen.DBType = EnumClass.DataBaseTypeEnum.oracle Then
+            If DBType = EnumClass.DataBaseTypeEnum.oracle Then
                 ' On Oracle the table is an ordinary table made by CREATE TABLE AS, so its name
                 ' carries the time, a random number and the terminal id to keep concurrent runs
                 ' apart. Any table of the same name is dropped first so the create does not fail.
@@ -76,7 +76,7 @@ Partial Public Class ClsReport2
                 End If
 
 
-                If basGen.DBType = EnumClass.DataBaseTypeEnum.oracle Then
+                If DBType = EnumClass.DataBaseTypeEnum.oracle Then
 
                     ' The balance is taken as at pTDate. It is the closing balance on pTDate when
                     ' a balances row exists for that date. Otherwise it is the opening balance
@@ -95,8 +95,8 @@ Partial Public Class ClsReport2
                         & " c.CurrencyCode " _
                         & "   from accounts s ,accountmaster b,accounttype c " _
                         & "where UPPER(c.CurrencyCode) = UPPER(s.CurrencyCode) and  s.AcType = c.Code And s.Acno = b.Acno " _
-                        & " and (nvl(s.status,0) <> 9 or (nvl(s.status,0)=9 and s.closingdate > '" & basGen.GetDateStringForSQL(pTDate, False) & "')) and c.basetype in (3,4,5) and " _
-                        & " s.OpeningDate between '" & basGen.GetDateStringForSQL(pFDate, False) & "' and '" & basGen.GetDateStringForSQL(pTDate, False) & "' and " _
+                        & " and (nvl(s.status,0) <> 9 or (nvl(s.status,0)=9 and s.closingdate > '" & GetDateStringForSQL(pTDate, False) & "')) and c.basetype in (3,4,5) and " _
+                        & " s.OpeningDate between '" & GetDateStringForSQL(pFDate, False) & "' and '" & GetDateStringForSQL(pTDate, False) & "' and " _
                         & " s.acno  between " & mSacno & " and " & mEacno
 
                 Else
@@ -113,8 +113,8 @@ Partial Public Class ClsReport2
                          & " c.CurrencyCode  into " & TemLimitSlab & "  " _
                          & " from accounts s ,accountmaster b,accounttype c " _
                          & "where c.CurrencyCode  = s.CurrencyCode and  s.AcType = c.Code And s.Acno = b.Acno " _
-                         & " and (IsNull(s.status,0) <> 9 or (IsNull(s.status,0)=9 and s.closingdate > '" & basGen.GetDateStringForSQL(pTDate, False) & "')) and c.basetype in (3,4,5) and " _
-                         & " s.OpeningDate between '" & basGen.GetDateStringForSQL(pFDate, False) & "' and '" & basGen.GetDateStringForSQL(pTDate, False) & "' and " _
+                         & " and (IsNull(s.status,0) <> 9 or (IsNull(s.status,0)=9 and s.closingdate > '" & GetDateStringForSQL(pTDate, False) & "')) and c.basetype in (3,4,5) and " _
+                         & " s.OpeningDate between '" & GetDateStringForSQL(pFDate, False) & "' and '" & GetDateStringForSQL(pTDate, False) & "' and " _
                          & " s.acno  between " & mSacno & " and " & mEacno
 
                 End If

@@ -8,8 +8,6 @@ Imports CrystalDecisions.CrystalReports.Engine
 
 Partial Public Class ClsReportBr1
     Inherits clsCommon
-    Public Property gBankName As String
-    Public Property gBranchName As String
     ''' <summary>
     ''' Builds the TD passbook from report 9069. The main table takes DtDep, and transactions go to
     ''' the rptTrns subreport. If GetReport returns False, clsRpt.m_Report is still returned rather

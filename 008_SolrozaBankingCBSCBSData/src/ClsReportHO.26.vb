@@ -1,7 +1,6 @@
 Imports System.Data.OleDb
 Imports System.Data.OracleClient
 Imports Solroza.Banking.CBS.Enums
-Imports Solroza.Banking.CBS.Enums
 Imports Solroza.Banking.CBS.Functions
 Imports System.Configuration
 

@@ -5,7 +5,6 @@ Imports System.Configuration
 
 
 Imports Solroza.Banking.CBS.Enums
-Imports Solroza.Banking.CBS.Enums
 Imports Solroza.Banking.CBS.Functions
 
 Imports C1.C1Excel.C1XLBook

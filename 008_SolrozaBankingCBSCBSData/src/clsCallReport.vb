@@ -10,6 +10,11 @@ Public Class clsCallReport
     ''' <summary>Report type of the loaded report, from the ReportType setting; 0 when it is not set.</summary>
     Public mByteReportType As Byte
 
+    ''' <summary>Report numbers (the number ends the name).</summary>
+    Public Enum REPORT_ID
+        rptLoanBalanceRegister_10236 = 10236
+    End Enum
+
     ''' <summary>
     ''' Loads report pReportId from the report folder (setting RPTPath) as &lt;RPTPath&gt;\&lt;pReportId&gt;.rpt
     ''' into a new m_Report and returns True. When the layout can't be loaded, False is returned and

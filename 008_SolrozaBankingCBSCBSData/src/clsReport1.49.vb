@@ -416,7 +416,7 @@ Partial Public Class ClsReport1
 
             ' Start and end account are both pStartAcno, so the table holds one account's rows.
             ' The overdue totals come back through the ByRef arguments.
-            Call Loan_OverDue_Calculation_Table(pStartAcno, pStartAcno, outLoanOverDue, outLimitOverDue, , , , , , , , , , , , , mWorkingDate, TerminalId, True, 0)
+            Call Loan_OverDue_Calculation_Table(pStartAcno, pStartAcno, outLoanOverDue, outLimitOverDue, 0, 0, 0, 0, 0, 0, 0, 0, 0, Nothing, 0, "", mWorkingDate, TerminalId, True, 0)
 
             ' The select is read before the Finally block runs, so the rows are in hand before the
             ' table is dropped.

@@ -177,7 +177,7 @@ Partial Public Class clsReport4
                 sbSQL.Append(" from cashier  ")
                 sbSQL.Append(" group by currencycode order by currencycode ")
                 AddToLog("GetValutStatusRep", sbSQL.ToString)
-                ds = OpenDataSet(sbSQL.ToString, Nothing)
+                ds = OpenDataSet(sbSQL.ToString)
                 ' The table order follows the statement order: vault summary first, then cashier
                 ' receipts and payments.
                 DtSummary = ds.Tables(0)

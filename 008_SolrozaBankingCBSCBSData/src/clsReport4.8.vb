@@ -8,7 +8,6 @@ Imports System.Data.SqlClient
 Imports System.Data.OracleClient
 Imports Solroza.Banking.CBS.Enums
 Imports System.Linq
-Imports Solroza.Banking.CBS.Enums
 Partial Public Class clsReport4
     Inherits clsCommon
     ''' <summary>

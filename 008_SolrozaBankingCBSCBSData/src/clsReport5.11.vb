@@ -230,7 +230,7 @@ Partial Public Class clsReport5
         Catch ex As Exception
             ' Any failure above, including CDate on a date argument that cannot be converted, is
             ' rethrown through LANVOVEXError with g_modName.
-            Throw LANVOVEXError(ex, , g_modName)
+            Throw LANVOVEXError(ex, "", g_modName)
         End Try
 
         ' This line is reached only when rows were found and bound.

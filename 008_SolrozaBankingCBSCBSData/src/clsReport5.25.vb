@@ -44,7 +44,7 @@ Partial Public Class clsReport5
 
             ' The UI culture name, uppercased later, must match Constitution.langid, so
             ' constitution names come in the user's language.
-            Dim ltmpculture As Globalization.CultureInfo
+            Dim ltmpculture As System.Globalization.CultureInfo
             ltmpculture = Threading.Thread.CurrentThread.CurrentUICulture
             strConst = (ltmpculture.TextInfo.CultureName)
             ltmpculture = Nothing
@@ -405,7 +405,7 @@ Partial Public Class clsReport5
             If item.Length >= 2 AndAlso item.StartsWith("'") AndAlso item.EndsWith("'") Then
                 Dim inner As String = item.Substring(1, item.Length - 2).Replace("''", "'")
                 items.Add("'" & inner.Replace("'", "''") & "'")
-            ElseIf Decimal.TryParse(item, Globalization.NumberStyles.AllowLeadingSign Or Globalization.NumberStyles.AllowDecimalPoint, Globalization.CultureInfo.InvariantCulture, dummy) Then
+            ElseIf Decimal.TryParse(item, System.Globalization.NumberStyles.AllowLeadingSign Or System.Globalization.NumberStyles.AllowDecimalPoint, System.Globalization.CultureInfo.InvariantCulture, dummy) Then
                 items.Add(item)
             Else
                 Throw New ArgumentException("Invalid code list.", "strCode")

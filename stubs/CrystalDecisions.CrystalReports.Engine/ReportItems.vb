@@ -4,12 +4,13 @@
 ''' The named collections of a report (areas, sections, report objects, formula fields, tables,
 ''' subreports). No layout file is read, so an item is made on its first lookup: by name
 ''' (any case), or by index, when as many items as needed are made with names from nameAt.
-''' Later lookups give back the same item, with what the code set on it.
+''' Later lookups give back the same item, with what the code set on it. Like the engine's
+''' collections it is a ReadOnlyCollectionBase (the items are its InnerList).
 ''' </summary>
 Public Class ReportItems(Of T As Class)
+    Inherits System.Collections.ReadOnlyCollectionBase
     Implements IEnumerable(Of T)
 
-    Private ReadOnly mItems As New List(Of T)
     Private ReadOnly mByName As New Dictionary(Of String, T)(StringComparer.OrdinalIgnoreCase)
     Private ReadOnly mMake As Func(Of String, T)
     Private ReadOnly mNameAt As Func(Of Integer, String)
@@ -28,37 +29,27 @@ Public Class ReportItems(Of T As Class)
                 If Not mByName.TryGetValue(name, found) Then
                     found = mMake(name)
                     mByName.Add(name, found)
-                    mItems.Add(found)
+                    InnerList.Add(found)
                 End If
                 Return found
             End If
             Dim position As Integer = CInt(index)
             If position < 0 Then Throw New ArgumentOutOfRangeException("index")
-            Dim k As Integer = mItems.Count
-            While mItems.Count <= position
+            Dim k As Integer = InnerList.Count
+            While InnerList.Count <= position
                 Dim name As String = mNameAt(k)
                 k += 1
                 If Not mByName.ContainsKey(name) Then
                     Dim made As T = mMake(name)
                     mByName.Add(name, made)
-                    mItems.Add(made)
+                    InnerList.Add(made)
                 End If
             End While
-            Return mItems(position)
+            Return CType(InnerList(position), T)
         End Get
     End Property
 
-    Public ReadOnly Property Count() As Integer
-        Get
-            Return mItems.Count
-        End Get
-    End Property
-
-    Public Function GetEnumerator() As IEnumerator(Of T) Implements IEnumerable(Of T).GetEnumerator
-        Return mItems.GetEnumerator()
-    End Function
-
-    Private Function GetEnumeratorUntyped() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return mItems.GetEnumerator()
+    Public Shadows Function GetEnumerator() As IEnumerator(Of T) Implements IEnumerable(Of T).GetEnumerator
+        Return InnerList.Cast(Of T)().GetEnumerator()
     End Function
 End Class
