@@ -135,7 +135,7 @@ Private Sub AddToLog(ByVal pFunctionName As String, ByVal pQuery As String)
         GetSocietyList = OpenDataTable(mSql, "", True)
     End Function
     Public Function GetSocietyAccountList(ByVal mCustNo As Int64) As DataTable
-        Dim ci As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentUICulture
+        Dim ci As System.Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentUICulture
         Dim mSql As String
         ' The UI culture name picks which language the purpose descriptions come back in.
         Dim StrLang As String = ci.TextInfo.CultureName
