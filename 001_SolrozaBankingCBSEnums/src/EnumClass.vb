@@ -374,6 +374,11 @@ Public Class EnumClass
         InternetTransferToRegisteredBenepaidToBanks
         InternetTransferToRegisteredBenepaidToOthers
         InternetTransferToRegisteredBenepaidToInsurance
+        LoanOverdue
+        LoanMaturity
+        ACCOUNTOPENED
+        ScheduleInstructionnotExecuted
+        LetterofCreditexpirydate
     End Enum
 
     Public Enum AlertTypesEnum
@@ -742,6 +747,7 @@ Public Class EnumClass
         Expenditure
         Liability
         Income
+        Trading
     End Enum
 
     Public Enum BankCrLineStatusEnum
@@ -837,6 +843,12 @@ Public Class EnumClass
         NomineesBank
         SYNOROBank
         ZALLETOKar
+        TalleVex
+        FennoMex
+        CyvaZa
+        CydeNex
+        Overseas
+        NonScheduledUCB
     End Enum
 
     Public Enum BankNatureEnum
@@ -1075,6 +1087,10 @@ Public Class EnumClass
         FENMELIO
         [Private]
         RBI_CBS
+        IslamicBank
+        TortezaCentralCoOpBank
+        JuspayPayGate
+        enmBankNature_BranchBanking
         Islamic_Afghani
         IBA
         British
@@ -1140,6 +1156,8 @@ Public Class EnumClass
         FOutstation
         FLocal
         FClearing
+        Outward
+        Purchased
     End Enum
 
     Public Enum BaseType
@@ -1277,6 +1295,8 @@ Public Class EnumClass
         TrustCC
         CorporateHouseCC
         HighNetworthIndCC
+        S_GODOWN
+        INVENTORY
     End Enum
 
     Public Enum BCPOStatusEnum
@@ -1388,6 +1408,20 @@ Public Class EnumClass
         iBillPaymentControl
         iMailTransferControl
         iICCCOntrol
+    End Enum
+
+    Public Enum BILLSCTRLTYPE
+        OCC
+        OBC
+        LCP
+        ICC
+        IBC
+        CollectionCharges
+        DemandBillRemittance
+        COMM
+        DD
+        MT
+        HomeCurrChequeRemittance
     End Enum
 
     Public Enum BookingClgTrnOption
@@ -1521,6 +1555,50 @@ Public Class EnumClass
     Public Enum ButtonMode
         btnFind
         btnAdd
+    End Enum
+
+    ' Enums that 008 callers (files c, da..dc, issue 7) use and no file held.
+    Public Enum CollTrnStatus
+        Postive
+    End Enum
+
+    Public Enum CollTrnType
+        Cash
+        Clearing
+        Transfer
+        OCC
+    End Enum
+
+    Public Enum CustomerCategory
+        General
+        Staff
+        SeniorCitizen
+        All
+        WithOutStaffandSC
+    End Enum
+
+    Public Enum enProductIntegration
+        IBS
+    End Enum
+
+    Public Enum Priority
+        Low
+    End Enum
+
+    Public Enum TranType
+        CrVoucher
+        DrVoucher
+        DrBCVoucher
+        DepositTrn
+        TransferTrn
+        ValidTrn
+        TransferFromCashier
+        AccountDebited
+        AccountCredited
+    End Enum
+
+    Public Enum UserDeptWiseAutho
+        UsedFor
     End Enum
 
     Public Enum CardProdStatusEnum
@@ -2371,6 +2449,7 @@ Public Class EnumClass
         OBDC
         Remittance
         ICCandIBC
+        All
     End Enum
 
     Public Enum enChqStationaryType
@@ -2738,6 +2817,7 @@ Public Class EnumClass
 
     Public Enum EnumOperationMode
         Singly
+        SingleOrAnyOne
     End Enum
 
     Public Enum EnumPenalIntCalcProcess
@@ -2794,6 +2874,8 @@ Public Class EnumClass
     Public Enum enumStatus
         statusDeleted
         statusGood
+        CBS_STATUS_PENDING_TO_MAJOR
+        CBS_STATUS_IRREGULAR
     End Enum
 
     Public Enum EnumTDInterestReference
@@ -4308,6 +4390,7 @@ Public Class EnumClass
         rTrialBalSummaryWithOutOpening
         rTrialBalanceNepalWithOutOpening
         rTrialBalWithOutOpening
+        UnClaimedDepositForRBI
     End Enum
 
     Public Enum ReportId
@@ -4364,6 +4447,11 @@ Public Class EnumClass
         PeldavoLoanStatementReport
         FDLedgerForPeldavo
         GLPLTransReport
+        ALMFDRATEAMOUNTHOA
+        ALMFDRATEAMOUNTSCH4
+        RPTMNGNDTRAN
+        iCBS_MngDayEnd4GrandTotal
+        rptBranchWiseSplDep
     End Enum
 
     Public Enum ReportOption
@@ -6020,6 +6108,11 @@ Public Class EnumClass
         ATM
         CardTrn
         CI
+        AuthKey
+        Bill
+        CashIn
+        Clearing
+        Transfer
         TransferAccountingEntry
     End Enum
 
@@ -6058,6 +6151,9 @@ Public Class EnumClass
         JournalCredit
         TransferCredit
         TransferDebit
+        RecordedInt
+        PayChq
+        InterestAccrued
     End Enum
 
     Public Enum VoucherTypesEnum
@@ -6867,6 +6963,10 @@ Public Class EnumClass
         PtrCommCash
         TellerClosingCashTfr
         VchType_ContraCash
+        TransactionRestrictedForNPAManualBatch
+        Cheque
+        ClgOutward_Outwd
+        iVT_ReleaseVoucher
     End Enum
 
     Public Enum WanConnectionEnum
@@ -6885,7 +6985,90 @@ Public Class EnumClass
         Yes = 1
     End Enum
 
+    Public Enum BillKind
+        OwnBranch
+        OtherBranch
+        OtherInstitute
+        AgentBranch
+    End Enum
+
+    Public Enum eAccountType
+        ACCOUNT_TYPE_CASHCREDIT
+        ACCOUNT_TYPE_LOANS
+        Cash
+        Deposit
+        DepositLoans
+        DepositsScheme
+        FDAccounts
+        Guarantee
+        ID_CC_ACCOUNT
+        ID_LOAN_ACCOUNT
+        Loan
+        Loans
+        Locker
+        RecurringAccount
+        SBAccounts
+        Saving
+        TermDeposit
+        eCurrentAndSavings
+        eDeposits
+        eGLPL
+        eLoans
+        eLocker
+        ePayorder
+    End Enum
+
+    Public Enum eDepositOption
+        ExtensionOnly
+        DepDateChange
+        AcNoChange
+    End Enum
+
+    Public Enum eFixedDepositOptionType
+        IntReversal
+        RateChange
+        RenewalRequest
+    End Enum
+
+    Public Enum enumLineType
+        enmLineType_SingleLine
+        enmLineType_Total2
+        enmLineType_Total3
+    End Enum
+
+    Public Enum EnumTransactionReasonCode
+        CBS_TRANS_REASON_CODE_INOP_AC_ACTIVET
+        CBS_TRANS_REASON_CODE_DORMANT_AC_ACTIVET
+    End Enum
+
+    Public Enum ern_Such_Line_Type
+        Next_Line
+        Page_Break
+        Page_End
+    End Enum
+
+    Public Enum GLBalanceSheetType
+        AssetOrExpense = 1
+        LiabilityOrIncome = 2
+    End Enum
+
+    Public Enum PatternTypeEnum
+        TDS
+    End Enum
+
+    Public Enum PrintVouEnum
+        Printed = 1
+    End Enum
+
+    Public Enum RemitBrParameterEnum
+        Printing
+    End Enum
+
+    Public Enum UserDeptWiseAuth
+        EnableDeptWiseAuth = 1
     ' Report numbers and options named by the 008 report classes (issue 11).
+    End Enum
+
     Public Enum EnumTrnScroll
         Transfer
         BranchWise
@@ -6901,28 +7084,315 @@ Public Class EnumClass
         ISOResponsed
     End Enum
 
-    Public Enum eAccountType
-        SBAccounts
-        FDAccounts
-        RecurringAccount
-        DepositLoans
-        DepositsScheme
-        ID_LOAN_ACCOUNT
-        ID_CC_ACCOUNT
-        eLocker
-        eGLPL
-        eDeposits
-        eLoans
-        eCurrentAndSavings
-        ePayorder
-        Saving
-        ACCOUNT_TYPE_CASHCREDIT
-        ACCOUNT_TYPE_LOANS
-        Deposit
-        Loan
-        Cash
-        TermDeposit
+
+    Public Enum EnIbcStatus
+        IBCModified
+        IBCBookSupAuth
+        IBCChqReceived
+        IBCChqRealised
+        IBCChqReturned
+        IBCChqRemitted
+        IBCChqRemitAuth
+        IBCReturned
+        IBCReturnAuth
+        IBCAccepted
     End Enum
+
+    Public Enum enumPinTypes
+        TrnPin
+        TrnPin2
+        MobBankPin
+        MobTrnPin1
+        MobTrnPin2
+    End Enum
+
+    Public Enum enuVoucherType
+        VchInterestCredit
+        VchPenalInterest
+        VchTermAcDebitInterest
+        VchInterestRealisation
+        InterestType
+    End Enum
+
+    Public Enum eAuthorised
+        Pending
+        notAuthorised
+        Authorised
+        correction
+        closingAuthorisation
+    End Enum
+
+    Public Enum BCPOStatus
+        Remitted
+        Paid
+        Stop_Payment
+        Duplicate_Issued
+        Revalidated
+    End Enum
+
+    Public Enum EnumAuthorisationStatus
+        Auth_Reversed
+        Auth_Modify
+        Auth_Authorised
+        UnAuthorised
+    End Enum
+
+    Public Enum ChequeStatus
+        Paid
+        Cleared
+        Lost
+        Unpaid
+    End Enum
+
+    Public Enum TypeOfAccount
+        LoanAccount
+        OperativeAccount
+        SBAccount
+        Receipts_Payments
+        TTAccount
+    End Enum
+
+    Public Enum OBCBaseType
+        InwBaseType
+        BaseType
+        BuyerBaseType
+        OBCParty
+    End Enum
+
+    Public Enum DBTrnTypeEnum
+        Debit_PayableAccount
+        Trsf_From_Party_Ac
+        Receipt_By_Cash
+    End Enum
+
+    Public Enum ProvisionBase
+        Interest
+        UnSecurity
+        Principal
+    End Enum
+
+    Public Enum EnumProvisionType
+        ProvisionOnInterest
+        ProvisionOnSecured
+        ProvisionOnUnsecured
+    End Enum
+
+    Public Enum EnOCCStatus
+        Returned
+        Closed
+        Lost
+    End Enum
+
+    Public Enum OBCStatus
+        OBCStatusTranferred
+        OBCStatusRealised
+        OBCStatusClosed
+    End Enum
+
+    Public Enum iBase
+        enuICC
+        enuIBC
+    End Enum
+
+    Public Enum GetTransType
+        Interest_Debit_Applied
+        Transfer_to_Applied_Accounts
+    End Enum
+
+    Public Enum enuTrnType
+        TrnTypeInterestApply
+        TrnTypeContra
+    End Enum
+
+    Public Enum AccountTrnTypeEnum
+        Accumulated
+        Interest
+    End Enum
+
+    Public Enum EnumAuthorise
+        Authorised
+        NotAuthorised
+    End Enum
+
+    Public Enum EnumAcInfo
+        Open
+        Allocated
+    End Enum
+
+    Public Enum NPAReason
+        EffectiveDateOfAcquiNPAAcSoldOn
+        DailyBasis
+    End Enum
+
+    Public Enum Boolean_Dr_Cr
+        CR
+        DR
+    End Enum
+
+    Public Enum DrInterestIndicator
+        ComputeInterestOnPerfectAssets
+        DoNotComputeInterest
+    End Enum
+
+    Public Enum NPANature
+        NPAInterestProvision
+        NPAPrincipalProvision
+    End Enum
+
+    Public Enum AccountType
+        AdvancesAc
+        LoanAccount
+    End Enum
+
+    Public Enum EnumNPACode
+        NPA1
+        NPA2
+    End Enum
+
+    Public Enum TrnTypes
+        AmortiseInterestWithChargeCutting
+        OCCDiffInterest
+        Transfer
+        NewLoanLedgerfees
+    End Enum
+
+    Public Enum eValidationMode
+        WithKey
+        ForDelete
+    End Enum
+
+
+    Public Enum OCCOBCBaseType
+        OCCOBCBaseType_SightBills
+        OCCOBCBaseType_BillsForDiscount
+    End Enum
+
+    Public Enum enOBCAccounts
+        OBCAccountsBillPurchase
+        OBCAccountsBillDiscount
+    End Enum
+
+    Public Enum EnOBCDrCr
+        DE
+        CI
+    End Enum
+
+    Public Enum SpaceEnum
+        OBC
+        CHN
+    End Enum
+
+    Public Enum enumBaseType
+        BasePOD
+        BaseTermDeposit
+    End Enum
+
+    Public Enum TransType
+        Contra
+        PurchaseOfDemandDraft
+        TransferWithdraw
+    End Enum
+
+    Public Enum enumUserTypes
+        IBBank
+    End Enum
+
+    Public Enum enumEBankAvailability
+        Allowed
+    End Enum
+
+    Public Enum TransactionNature
+        Credit
+    End Enum
+
+    Public Enum enuTransactionType
+        AutoJV
+    End Enum
+
+    Public Enum LimitProcessAgainst
+        Securityline
+    End Enum
+
+    Public Enum enumBaseRBI
+        Clean
+    End Enum
+
+    Public Enum eStatus
+        Closed
+    End Enum
+
+    Public Enum eAccountInspectionType
+        PendingForInspection
+    End Enum
+
+    Public Enum BaseTypes
+        Savings
+        Current
+        Minor
+        OverDraftCash
+        CC
+        BankGuarantee
+        Loans
+        DailyDeposits
+        Customer
+        GLPL
+        Loan
+    End Enum
+
+    Public Enum TableNames
+        LoanRebate
+    End Enum
+
+    Public Enum VoucherNumbers
+        LoanRebate
+    End Enum
+
+    Public Enum eAccountBaseType
+        eInventoryBaseType
+        eDepositBaseType
+        Loan
+    End Enum
+
+    Public Enum InterestCalcType
+        FD
+    End Enum
+
+    Public Enum InterestPaymentRestFD
+        Monthly
+    End Enum
+
+    Public Enum EnumInstrumentType
+        DailyTransactions
+    End Enum
+
+    Public Enum EnumDataUpdate
+        Insert_
+    End Enum
+
+    Public Enum EnumProcess
+        Completed
+    End Enum
+
+    Public Enum Boolean_Int
+        [True]
+    End Enum
+
+    Public Enum EnumIntIndicator
+        DOTRENDATE_INTJV
+    End Enum
+
+    Public Enum TrnTypeGroup
+        BillsType
+    End Enum
+
+    Public Enum PostingModule
+        OCC
+    End Enum
+
+    Public Enum eGeneralStatus
+        Closed
+    End Enum
+
 
     Public Enum eBaseTypes
         BT_CURACC
@@ -7163,6 +7633,64 @@ Public Class EnumClass
         HO_Clearing_Banks
         HoExtract
         RptALMFdPeriodAmt
+        ID_LOAN_ACCOUNT
+        ID_CC_ACCOUNT
+        eLoans
+        eCurrentAndSavings
+        ePayorder
+        Saving
+        eGLPL
+        eDeposits
+        eLocker
+        ACCOUNT_TYPE_CASHCREDIT
+        ACCOUNT_TYPE_LOANS
+    End Enum
+
+    Public Enum DataTransferFromClass
+        FromOtherClass
+    End Enum
+
+    Public Enum iPay
+        ddOnPressrdPay
+    End Enum
+
+    Public Enum IncomeLekageCategory
+        ChargesSaved
+    End Enum
+
+    Public Enum OBCAuthoType
+        OBCAuthoType_Supervised
+    End Enum
+
+    Public Enum ChannelEnum
+        Normal
+    End Enum
+
+    Public Enum VouEnum
+        OBC_VCH_CLEAR
+    End Enum
+
+    Public Enum InstrumentType
+        SystemGenerated
+    End Enum
+
+    Public Enum enumModId
+        Occ
+    End Enum
+
+    Public Enum enumBankNatureCode
+        BankNatureCode
+    End Enum
+
+    Public Enum BillType
+        OutStandingType
     End Enum
 
 End Class
+
+''' <summary>
+''' The database a data class sends a statement to (IBB: the inter-bank club database of TrnNetClub).
+''' </summary>
+Public Enum Database
+    IBB
+End Enum
