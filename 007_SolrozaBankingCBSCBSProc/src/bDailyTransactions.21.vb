@@ -233,7 +233,7 @@ Partial Public Class bDailyTransactions
 
             ' The account type is refreshed from the account number before the fields are copied
             ' into rsMain.
-            mvarAcType = Me.Item(mvarAcNo)
+            mvarAcType = Me.gAccountType(mvarAcNo)
 
 
             ''The key fields would be filled in by now!!!!!

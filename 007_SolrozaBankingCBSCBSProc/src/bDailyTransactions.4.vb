@@ -148,6 +148,61 @@ Partial Public Class bDailyTransactions
     End Function
 
     ''' <summary>
+    ''' Saves this voucher. Update rewrites the row loaded by GetRecord; every other mode (Insert,
+    ''' AuthoriseRecord for the legs GenerateInterBranchTrans posts, or no argument) adds a new row on
+    ''' the branch working date with its scroll and batch numbers. The row is saved through
+    ''' UpdateDailyTransaction, then the clearing, cheque, remittance, government, utility, HO, MTTT,
+    ''' IBIT, locker, other-payment, passing and loan-interest details follow, each acting only for
+    ''' its own kind of voucher, and last the account balances (UpdateAccounts), whose result is
+    ''' returned.
+    ''' </summary>
+    Public Function InsertUpdateRecord(Optional ByRef UpdateMode As DataUpdateEnum = DataUpdateEnum.Insert) As Boolean
+        Dim SaveMode As DataUpdateEnum
+        Dim blnReturn As Boolean
+        Try
+            If objTrans Is Nothing Then objTrans = New dDailytransactions
+            If UpdateMode = DataUpdateEnum.Update AndAlso rsMain IsNot Nothing AndAlso rsMain.Rows.Count > 0 Then
+                SaveMode = DataUpdateEnum.Update
+                OldTrnAmount = IIf(IsDBNull(rsMain.Rows(0)("Amount")), 0, rsMain.Rows(0)("Amount"))
+            Else
+                SaveMode = DataUpdateEnum.Insert
+                ' A missing or invalid date falls back to the branch working date, and a missing
+                ' value date to the transaction date.
+                If IsDateNull(mvarTrnDate) OrElse Not IsDate(mvarTrnDate) Then mvarTrnDate = FetchWorkingDate(mvarBranchCode)
+                If IsDateNull(mvarValueDate) Then mvarValueDate = mvarTrnDate
+                mvarEntryTime = Now
+                If mvarAuthorised <> 0 AndAlso IsDateNull(mvarAuthorisationTime) Then mvarAuthorisationTime = Now
+                OldTrnAmount = 0
+                AssignScrollID()
+                rsMain = objTrans.GetRecord(mvarBranchCode, CDate(mvarTrnDate), 0, "", Nothing)
+                rsMain.Rows.Add(rsMain.NewRow)
+            End If
+
+            blnReturn = UpdateDailyTransaction()
+            If blnReturn Then
+                UpdateCreditClearing(SaveMode)
+                UpdateDebitCash(SaveMode)
+                UpdateDebitClearing(SaveMode)
+                UpdateDebitTransfer(SaveMode)
+                UpdateRemitDetails(SaveMode)
+                UpdateGovtDetails(SaveMode)
+                UpdateUtilityDetails(SaveMode)
+                UpdateHOTransactions(SaveMode)
+                UpdateMTTT_Transactions(SaveMode)
+                UpdateIBITDetails(SaveMode)
+                UpdateLockerDetails(SaveMode)
+                UpdateOthPayDetails(SaveMode)
+                UpdatePassingTrnIndicators(SaveMode)
+                UpdateLoanIntDetails(SaveMode)
+                blnReturn = UpdateAccounts(SaveMode)
+            End If
+            Return blnReturn
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
+        End Try
+    End Function
+
+    ''' <summary>
     ''' The result is True whenever the transaction row exists, even if the account lookup below
     ''' fails and no related details are loaded.
     ''' </summary>

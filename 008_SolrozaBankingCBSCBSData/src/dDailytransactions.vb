@@ -119,6 +119,21 @@ Partial Public Class dDailytransactions
 
     End Function
 
+    ''' <summary>
+    ''' Saves the rows of a table read by GetRecord. A new row without an Auto number takes the
+    ''' next one from GetNextAutoNo, so the caller can read it back from the row after the save.
+    ''' </summary>
+    Public Function InsertUpdateRecord(ByRef dt As DataTable) As Boolean
+        Try
+            For Each row As DataRow In dt.Rows
+                If row.RowState = DataRowState.Added AndAlso IsDBNull(row("Auto")) Then row("Auto") = GetNextAutoNo(TableName)
+            Next
+            Return UpdateDataTable(dt, True)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName, True)
+        End Try
+    End Function
+
     Public Function UpdateAuthorised(ByVal BranchID As Integer, ByVal TrnDate As Date, ByVal auto_Renamed As Integer) As Boolean
         Dim Rows As Integer
 
