@@ -46,6 +46,7 @@ Partial Public Class bDailyTransactions
         Dim mPreMatRate As Single
         Dim TmpStr As String
         Dim mWithdrawal As Decimal
+        Dim TmpAcNo As Double
         Dim TmpDepNo As Short
         Dim CashPayAmt As Decimal
         Dim RenewAmountOverMaturity As Decimal

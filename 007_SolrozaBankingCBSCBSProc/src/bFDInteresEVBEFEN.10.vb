@@ -8,10 +8,6 @@ Imports Solroza.Banking.CBS.Enums.EnumClass
 Partial Public Class bFDInteresEVBEFEN
     Inherits BusinessCommon
 
-    ''' <summary>
-    ''' Passed to LANVOVEXError so wrapped errors name this class.
-    ''' </summary>
-    Private Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bFDInteresEVBEFEN"
 
     ''' <summary>
     ''' Adds the projected interest on the customer's (or TDS group's) other TDS-liable deposits

@@ -6,7 +6,6 @@ Imports Solroza.Banking.CBS.Enums.EnumClass
 Partial Public Class bFDInteresEVBEFEN
     Inherits BusinessCommon
 
-    Private Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bFDInteresEVBEFEN"
 
     Public Delegate Sub InfoMsgEventHandler(ByVal pMsg As String)
 

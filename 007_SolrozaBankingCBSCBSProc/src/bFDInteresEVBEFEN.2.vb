@@ -7,7 +7,6 @@ Imports Solroza.Banking.CBS.Enums
 Partial Public Class bFDInteresEVBEFEN
 	Inherits BusinessCommon
 	
-	Private Const g_modName As String = "Solroza.Banking.CBS.CBSProc." & "bFDInteresEVBEFEN"
 
 	'------ Global values for Reports---
 	'---- Record counter for reports ----------

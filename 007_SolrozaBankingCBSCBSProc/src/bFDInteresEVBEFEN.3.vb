@@ -3,7 +3,6 @@ Option Explicit On
 
 Partial Public Class bFDInteresEVBEFEN
     Inherits BusinessCommon
-    Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bFDInteresEVBEFEN"
 
     Private Function UpdateDepositMst(ByVal PDate As Date, ByVal pIntAmt As Decimal, ByVal pApplyOrProv As Byte, Optional ByVal pIsTDSApply As Boolean = False, Optional ByVal pTDSAmt As Decimal = 0, Optional ByVal pNewMatAmt As Decimal = 0, Optional ByVal pCurIntPaid As Decimal = 0) As Boolean
         Try

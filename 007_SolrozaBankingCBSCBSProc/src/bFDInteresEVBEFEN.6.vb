@@ -12,7 +12,6 @@ Partial Public Class bFDInteresEVBEFEN
 
 
     ' Local VB Error Handler
-    Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bFDInteresEVBEFEN"
 
 
     ''' <summary>

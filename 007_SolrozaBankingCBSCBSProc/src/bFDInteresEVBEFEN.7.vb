@@ -5,7 +5,6 @@ Imports Solroza.Banking.CBS.Enums.EnumClass
 Partial Public Class bFDInteresEVBEFEN
     Inherits BusinessCommon
 
-    Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bFDInteresEVBEFEN"
 
     Private objDeposit As New bDepositMaster
     Private objAcType As New bAccountType

@@ -16,7 +16,6 @@ Partial Public Class bFDInteresEVBEFEN
 
 
 #Region "Private Objects Used"
-    Private Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bFDInteresEVBEFEN"
 
     'Variables to print report
 

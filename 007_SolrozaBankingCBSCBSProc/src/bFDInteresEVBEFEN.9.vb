@@ -8,7 +8,6 @@ Imports Solroza.Banking.CBS.Enums
 Partial Public Class bFDInteresEVBEFEN
     Inherits BusinessCommon
 
-    Private Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bFDInteresEVBEFEN"
 
     ''' <summary>
     ''' Steps forward from ProvisionDueDate by the interest frequency and returns the last step not

@@ -9,7 +9,6 @@ Partial Public Class bFDInteresEVBEFEN
     ''' <summary>
     ''' Module name attached to errors raised from this class.
     ''' </summary>
-    Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bFDInteresEVBEFEN"
 
 
     Private mvarFrAcType As Integer

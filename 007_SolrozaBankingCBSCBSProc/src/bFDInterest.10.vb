@@ -5,7 +5,6 @@ Imports Solroza.Banking.CBS.CBSData
 Partial Public Class bFDInterest
     Inherits BusinessCommon
 #Region "Private Variables"
-    Private Const g_modName As String = "Solroza.Banking.CBS.CBSProc" & "." & NameOf(bFDInterest)
 
 
 #End Region
