@@ -700,16 +700,16 @@ Public Class bDailyDepositControl
                 ' The row value is compared to the property without converting DBNull to 0 first,
                 ' unlike FillProperties.
                 If .Rows(0)("PLCommissionAc") <> PLCommissionAc Then
-                    objChangeHistory.AddChanges(9999, iCorrectionBatchID, "DailyDepositControl", "PLCommissionAc", .Rows(0)("PLCommissionAc"), "Old PL Commission A/c: " & .Rows(0)("PLCommissionAc"), PLCommissionAc, "New PL Commission A/c: " & PLCommissionAc, 0, 0, presentDate, mvarOperator, Supervisor, 0, 0, , 1, 0)
+                    objChangeHistory.AddChanges(9999, iCorrectionBatchID, "DailyDepositControl", "PLCommissionAc", .Rows(0)("PLCommissionAc"), "Old PL Commission A/c: " & .Rows(0)("PLCommissionAc"), PLCommissionAc, "New PL Commission A/c: " & PLCommissionAc, 0, 0, presentDate, mvarOperator, Supervisor, 0, 0, Nothing, 1, 0)
                 End If
                 If .Rows(0)("PenaltyOnPremCl") <> PenaltyOnPremCl Then
-                    objChangeHistory.AddChanges(9999, iCorrectionBatchID, "DailyDepositControl", "PenaltyOnPremCl", .Rows(0)("PenaltyOnPremCl"), "Old Penalty On Premature Closure: " & .Rows(0)("PenaltyOnPremCl"), PenaltyOnPremCl, "New Penalty On Premature Closure: " & PenaltyOnPremCl, 0, 0, presentDate, mvarOperator, Supervisor, 0, 0, , 1, 0)
+                    objChangeHistory.AddChanges(9999, iCorrectionBatchID, "DailyDepositControl", "PenaltyOnPremCl", .Rows(0)("PenaltyOnPremCl"), "Old Penalty On Premature Closure: " & .Rows(0)("PenaltyOnPremCl"), PenaltyOnPremCl, "New Penalty On Premature Closure: " & PenaltyOnPremCl, 0, 0, presentDate, mvarOperator, Supervisor, 0, 0, Nothing, 1, 0)
                 End If
                 If .Rows(0)("PremPtyRecPLAc") <> PremPtyRecPLAc Then
-                    objChangeHistory.AddChanges(9999, iCorrectionBatchID, "DailyDepositControl", "PremPtyRecPLAc", .Rows(0)("PremPtyRecPLAc"), "Old Premature Penalty Rec. A/c: " & .Rows(0)("PremPtyRecPLAc"), PremPtyRecPLAc, "New Premature Penalty Rec. A/c: " & PremPtyRecPLAc, 0, 0, presentDate, mvarOperator, Supervisor, 0, 0, , 1, 0)
+                    objChangeHistory.AddChanges(9999, iCorrectionBatchID, "DailyDepositControl", "PremPtyRecPLAc", .Rows(0)("PremPtyRecPLAc"), "Old Premature Penalty Rec. A/c: " & .Rows(0)("PremPtyRecPLAc"), PremPtyRecPLAc, "New Premature Penalty Rec. A/c: " & PremPtyRecPLAc, 0, 0, presentDate, mvarOperator, Supervisor, 0, 0, Nothing, 1, 0)
                 End If
                 If .Rows(0)("PremPtyStChg") <> PremPtyStChg Then
-                    objChangeHistory.AddChanges(9999, iCorrectionBatchID, "DailyDepositControl", "PremPtyStChg", .Rows(0)("PremPtyStChg"), "Old Premature Penalty Stationary Chg. : " & .Rows(0)("PremPtyStChg"), PremPtyStChg, "New Premature Penalty Stationary Chg. :" & PremPtyStChg, 0, 0, presentDate, mvarOperator, Supervisor, 0, 0, , 1, 0)
+                    objChangeHistory.AddChanges(9999, iCorrectionBatchID, "DailyDepositControl", "PremPtyStChg", .Rows(0)("PremPtyStChg"), "Old Premature Penalty Stationary Chg. : " & .Rows(0)("PremPtyStChg"), PremPtyStChg, "New Premature Penalty Stationary Chg. :" & PremPtyStChg, 0, 0, presentDate, mvarOperator, Supervisor, 0, 0, Nothing, 1, 0)
                 End If
 
             End With

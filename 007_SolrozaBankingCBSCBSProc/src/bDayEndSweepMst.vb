@@ -286,20 +286,20 @@ Partial Public Class bDayEndSweepMst
                 ' supplies the old values.
                 If GetLongValue(.Rows(0).Item("FromAcNo")) <> FromAcNo Then
                     bDataChanged = True
-                    objchgHist.AddChanges(BranchCode, iBatchID, "Auto", "FromAcNo", GetLongValue(rsMain.Rows(0).Item("FromAcNo")), "Old FromAcNo : " & GetLongValue(rsMain.Rows(0).Item("FromAcNo")), FromAcNo, "New FromAcNo: " & FromAcNo, Auto, 0, dtWorkingDate, OPR, OPR, 1, CorrectedNode, System.DBNull.Value, Auto)
+                    objchgHist.AddChanges(BranchCode, iBatchID, "Auto", "FromAcNo", GetLongValue(rsMain.Rows(0).Item("FromAcNo")), "Old FromAcNo : " & GetLongValue(rsMain.Rows(0).Item("FromAcNo")), FromAcNo, "New FromAcNo: " & FromAcNo, Auto, 0, dtWorkingDate, OPR, OPR, 1, CorrectedNode, System.DBNull.Value, Auto, 0)
                 End If
 
 
                 If GetLongValue(.Rows(0).Item("ToAcNo")) <> ToAcNo Then
                     bDataChanged = True
-                    objchgHist.AddChanges(BranchCode, iBatchID, "Auto", "ToAcNo", GetLongValue(rsMain.Rows(0).Item("ToAcNo")), "Old ToAcNo : " & GetLongValue(rsMain.Rows(0).Item("ToAcNo")), ToAcNo, "New ToAcNo: " & ToAcNo, Auto, 0, dtWorkingDate, OPR, OPR, 1, CorrectedNode, System.DBNull.Value, Auto)
+                    objchgHist.AddChanges(BranchCode, iBatchID, "Auto", "ToAcNo", GetLongValue(rsMain.Rows(0).Item("ToAcNo")), "Old ToAcNo : " & GetLongValue(rsMain.Rows(0).Item("ToAcNo")), ToAcNo, "New ToAcNo: " & ToAcNo, Auto, 0, dtWorkingDate, OPR, OPR, 1, CorrectedNode, System.DBNull.Value, Auto, 0)
                 End If
 
                 ' Only FromAcNo, ToAcNo and Status are compared. Changes to BranchCode or OPR are
                 ' saved without a history entry.
                 If GetIntegerValue(.Rows(0).Item("Status")) <> Status Then
                     bDataChanged = True
-                    objchgHist.AddChanges(BranchCode, iBatchID, "Auto", "Status", GetIntegerValue(rsMain.Rows(0).Item("Status")), "Old Status : " & GetIntegerValue(rsMain.Rows(0).Item("Status")), Status, "New Status: " & Status, Auto, 0, dtWorkingDate, OPR, OPR, 1, CorrectedNode, System.DBNull.Value, Auto)
+                    objchgHist.AddChanges(BranchCode, iBatchID, "Auto", "Status", GetIntegerValue(rsMain.Rows(0).Item("Status")), "Old Status : " & GetIntegerValue(rsMain.Rows(0).Item("Status")), Status, "New Status: " & Status, Auto, 0, dtWorkingDate, OPR, OPR, 1, CorrectedNode, System.DBNull.Value, Auto, 0)
                 End If
 
             End With

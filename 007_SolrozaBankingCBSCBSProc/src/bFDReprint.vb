@@ -716,7 +716,7 @@ Public Class bFDReprint
                                         "New OldReceiptAlpha No:" & Me.OldReceiptAlpha, _
                                         Me.Acno, Me.DepositNo, _
                                         lWorkingDate, _
-                                        Me.Operator_Renamed, , , CType(CorrNode, Short), DBNull.Value, Me.Acno, Me.DepositNo)
+                                        Me.Operator_Renamed, 0, 0, CType(CorrNode, Short), DBNull.Value, Me.Acno, Me.DepositNo)
             End If
             If IIf(IsDBNull(lDataRow.Item("OldReceiptNo")), "", lDataRow.Item("OldReceiptNo")) <> Me.OldReceiptNo Then
                 Call objChg.AddChanges(lngBranchCode, _
@@ -729,7 +729,7 @@ Public Class bFDReprint
                                         "New OldReceiptNo:" & Me.OldReceiptNo, _
                                         Me.Acno, Me.DepositNo, _
                                         lWorkingDate, _
-                                        Me.Operator_Renamed, , , CType(CorrNode, Short), DBNull.Value, Me.Acno, Me.DepositNo)
+                                        Me.Operator_Renamed, 0, 0, CType(CorrNode, Short), DBNull.Value, Me.Acno, Me.DepositNo)
             End If
 
 
@@ -744,7 +744,7 @@ Public Class bFDReprint
                                         "New New Receipt Alpha:" & Me.NewReceiptAlpha, _
                                         Me.Acno, Me.DepositNo, _
                                         lWorkingDate, _
-                                        Me.Operator_Renamed, , , CType(CorrNode, Short), DBNull.Value, Me.Acno, Me.DepositNo)
+                                        Me.Operator_Renamed, 0, 0, CType(CorrNode, Short), DBNull.Value, Me.Acno, Me.DepositNo)
             End If
             If IIf(IsDBNull(lDataRow.Item("NewReceiptNo")), "", lDataRow.Item("NewReceiptNo")) <> Me.NewReceiptNo Then
                 Call objChg.AddChanges(lngBranchCode, _
@@ -757,7 +757,7 @@ Public Class bFDReprint
                                         "New New Receipt No:" & Me.NewReceiptNo, _
                                         Me.Acno, Me.DepositNo, _
                                         lWorkingDate, _
-                                        Me.Operator_Renamed, , , CType(CorrNode, Short), DBNull.Value, Me.Acno, Me.DepositNo)
+                                        Me.Operator_Renamed, 0, 0, CType(CorrNode, Short), DBNull.Value, Me.Acno, Me.DepositNo)
             End If
 
             ' PrintDate goes through CompareDate instead of <> because either side can hold
@@ -773,7 +773,7 @@ Public Class bFDReprint
                                         "New Print Date:" & Me.PrintDate, _
                                         Me.Acno, Me.DepositNo, _
                                         lWorkingDate, _
-                                        Me.Operator_Renamed, , , CType(CorrNode, Short), DBNull.Value, Me.Acno, Me.DepositNo)
+                                        Me.Operator_Renamed, 0, 0, CType(CorrNode, Short), DBNull.Value, Me.Acno, Me.DepositNo)
             End If
 
             If IIf(IsDBNull(lDataRow.Item("ReprintCode")), 0, lDataRow.Item("ReprintCode")) <> Me.ReprintCode Then
@@ -787,7 +787,7 @@ Public Class bFDReprint
                                         "New ReprintCode:" & Me.ReprintCode, _
                                         Me.Acno, Me.DepositNo, _
                                         lWorkingDate, _
-                                        Me.Operator_Renamed, , , CType(CorrNode, Short), DBNull.Value, Me.Acno, Me.DepositNo)
+                                        Me.Operator_Renamed, 0, 0, CType(CorrNode, Short), DBNull.Value, Me.Acno, Me.DepositNo)
             End If
 
             If IIf(IsDBNull(lDataRow.Item("Remark")), "", lDataRow.Item("Remark")) <> Me.Remark Then
@@ -801,7 +801,7 @@ Public Class bFDReprint
                                         "New Remark:" & Me.Remark, _
                                         Me.Acno, Me.DepositNo, _
                                         lWorkingDate, _
-                                        Me.Operator_Renamed, , , CType(CorrNode, Short), DBNull.Value, Me.Acno, Me.DepositNo)
+                                        Me.Operator_Renamed, 0, 0, CType(CorrNode, Short), DBNull.Value, Me.Acno, Me.DepositNo)
             End If
 
 
@@ -816,7 +816,7 @@ Public Class bFDReprint
                                         "New Operator:" & Me.Operator_Renamed, _
                                         Me.Acno, Me.DepositNo, _
                                         lWorkingDate, _
-                                        Me.Operator_Renamed, , , CType(CorrNode, Short), DBNull.Value, Me.Acno, Me.DepositNo)
+                                        Me.Operator_Renamed, 0, 0, CType(CorrNode, Short), DBNull.Value, Me.Acno, Me.DepositNo)
             End If
 
             If IIf(IsDBNull(lDataRow.Item("Status")), 0, lDataRow.Item("Status")) <> Me.Status Then
@@ -830,7 +830,7 @@ Public Class bFDReprint
                                         "New Status:" & Me.Status, _
                                         Me.Acno, Me.DepositNo, _
                                         lWorkingDate, _
-                                        Me.Operator_Renamed, , , CType(CorrNode, Short), DBNull.Value, Me.Acno, Me.DepositNo)
+                                        Me.Operator_Renamed, 0, 0, CType(CorrNode, Short), DBNull.Value, Me.Acno, Me.DepositNo)
             End If
 
             If IIf(IsDBNull(lDataRow.Item("ReprintFromModule")), 0, lDataRow.Item("ReprintFromModule")) <> Me.ReprintFromModule Then
@@ -844,7 +844,7 @@ Public Class bFDReprint
                                         "New ReprintFromModule:" & Me.ReprintFromModule, _
                                         Me.Acno, Me.DepositNo, _
                                         lWorkingDate, _
-                                        Me.Operator_Renamed, , , CType(CorrNode, Short), DBNull.Value, Me.Acno, Me.DepositNo)
+                                        Me.Operator_Renamed, 0, 0, CType(CorrNode, Short), DBNull.Value, Me.Acno, Me.DepositNo)
             End If
 
             If IIf(IsDBNull(lDataRow.Item("printfromnode")), 0, lDataRow.Item("printfromnode")) <> Me.PrintFromNode Then
@@ -858,7 +858,7 @@ Public Class bFDReprint
                                         "New printfromnode:" & Me.PrintFromNode, _
                                         Me.Acno, Me.DepositNo, _
                                         lWorkingDate, _
-                                        Me.Operator_Renamed, , , CType(CorrNode, Short), DBNull.Value, Me.Acno, Me.DepositNo)
+                                        Me.Operator_Renamed, 0, 0, CType(CorrNode, Short), DBNull.Value, Me.Acno, Me.DepositNo)
             End If
 
             If IIf(IsDBNull(lDataRow.Item("DupReceiptChgPattern")), 0, lDataRow.Item("DupReceiptChgPattern")) <> Me.DupReceiptChgPattern Then
@@ -872,7 +872,7 @@ Public Class bFDReprint
                                         "New DupReceiptChgPattern:" & Me.DupReceiptChgPattern, _
                                         Me.Acno, Me.DepositNo, _
                                         lWorkingDate, _
-                                        Me.Operator_Renamed, , , CType(CorrNode, Short), DBNull.Value, Me.Acno, Me.DepositNo)
+                                        Me.Operator_Renamed, 0, 0, CType(CorrNode, Short), DBNull.Value, Me.Acno, Me.DepositNo)
             End If
 
             If IIf(IsDBNull(lDataRow.Item("DupReceiptCharges")), 0, lDataRow.Item("DupReceiptCharges")) <> Me.DupReceiptCharges Then
@@ -886,7 +886,7 @@ Public Class bFDReprint
                                         "New DupReceiptCharges:" & Me.DupReceiptCharges, _
                                         Me.Acno, Me.DepositNo, _
                                         lWorkingDate, _
-                                        Me.Operator_Renamed, , , CType(CorrNode, Short), DBNull.Value, Me.Acno, Me.DepositNo)
+                                        Me.Operator_Renamed, 0, 0, CType(CorrNode, Short), DBNull.Value, Me.Acno, Me.DepositNo)
             End If
 
 
@@ -901,7 +901,7 @@ Public Class bFDReprint
                                         "New CashierAuto:" & Me.CashierAuto, _
                                         Me.Acno, Me.DepositNo, _
                                         lWorkingDate, _
-                                        Me.Operator_Renamed, , , CType(CorrNode, Short), DBNull.Value, Me.Acno, Me.DepositNo)
+                                        Me.Operator_Renamed, 0, 0, CType(CorrNode, Short), DBNull.Value, Me.Acno, Me.DepositNo)
             End If
 
             If IIf(IsDBNull(lDataRow.Item("TransactionCode")), 0, lDataRow.Item("TransactionCode")) <> Me.TransactionCode Then
@@ -915,7 +915,7 @@ Public Class bFDReprint
                                         "New TransactionCode:" & Me.TransactionCode, _
                                         Me.Acno, Me.DepositNo, _
                                         lWorkingDate, _
-                                        Me.Operator_Renamed, , , CType(CorrNode, Short), DBNull.Value, Me.Acno, Me.DepositNo)
+                                        Me.Operator_Renamed, 0, 0, CType(CorrNode, Short), DBNull.Value, Me.Acno, Me.DepositNo)
             End If
 
         Catch ex As Exception

@@ -792,17 +792,17 @@ Public Class bFlDSIQPattern
                 'Commpare and record the changes
                 If vFLDSIQBaseType <> Me.FLDSIQBaseType Then
                     Me.bDataChanged = True
-                    Call objHist.AddChanges(c_ChangeId, Me.iBatchID, "FLDSIQRatePattern", "FLDSIQBaseType", CStr(vFLDSIQBaseType), "Old FLDSIQBaseType : " & CStr(vFLDSIQBaseType), CStr(Me.FLDSIQBaseType), "New FLDSIQBaseType : " & CStr(Me.FLDSIQBaseType), Me.FLDSIQType, 0, vOpMode, Me.Operator_Renamed, , , CorrectedNode, Me.StartingDate, Me.FLDSIQType)
+                    Call objHist.AddChanges(c_ChangeId, Me.iBatchID, "FLDSIQRatePattern", "FLDSIQBaseType", CStr(vFLDSIQBaseType), "Old FLDSIQBaseType : " & CStr(vFLDSIQBaseType), CStr(Me.FLDSIQBaseType), "New FLDSIQBaseType : " & CStr(Me.FLDSIQBaseType), Me.FLDSIQType, 0, vOpMode, Me.Operator_Renamed, 0, 0, CorrectedNode, Me.StartingDate, Me.FLDSIQType, 0)
                 End If
 
                 If vFLDSIQType <> Me.FLDSIQType Then
                     Me.bDataChanged = True
-                    Call objHist.AddChanges(c_ChangeId, Me.iBatchID, "FLDSIQRatePattern", "FLDSIQType", CStr(vFLDSIQType) & "", "Old FLDSIQType : " & CStr(vFLDSIQType) & "", CStr(Me.FLDSIQType) & "", "New FLDSIQType : " & CStr(Me.FLDSIQType) & "", Me.FLDSIQType, 0, vOpMode, Me.Operator_Renamed, , , CorrectedNode, Me.StartingDate, Me.FLDSIQType)
+                    Call objHist.AddChanges(c_ChangeId, Me.iBatchID, "FLDSIQRatePattern", "FLDSIQType", CStr(vFLDSIQType) & "", "Old FLDSIQType : " & CStr(vFLDSIQType) & "", CStr(Me.FLDSIQType) & "", "New FLDSIQType : " & CStr(Me.FLDSIQType) & "", Me.FLDSIQType, 0, vOpMode, Me.Operator_Renamed, 0, 0, CorrectedNode, Me.StartingDate, Me.FLDSIQType, 0)
                 End If
 
                 If vFLDSIQRate <> Me.FLDSIQRate Then
                     Me.bDataChanged = True
-                    Call objHist.AddChanges(c_ChangeId, Me.iBatchID, "FLDSIQRatePattern", "FLDSIQRate", CStr(vFLDSIQRate) & "", "Old FLDSIQRate : " & CStr(vFLDSIQRate) & "", CStr(Me.FLDSIQRate) & "", "New FLDSIQRate : " & CStr(Me.FLDSIQRate) & "", Me.FLDSIQType, 0, vOpMode, Me.Operator_Renamed, , , CorrectedNode, Me.StartingDate, Me.FLDSIQType)
+                    Call objHist.AddChanges(c_ChangeId, Me.iBatchID, "FLDSIQRatePattern", "FLDSIQRate", CStr(vFLDSIQRate) & "", "Old FLDSIQRate : " & CStr(vFLDSIQRate) & "", CStr(Me.FLDSIQRate) & "", "New FLDSIQRate : " & CStr(Me.FLDSIQRate) & "", Me.FLDSIQType, 0, vOpMode, Me.Operator_Renamed, 0, 0, CorrectedNode, Me.StartingDate, Me.FLDSIQType, 0)
                 End If
 
                 ' Dates are compared as text. DBNull and Nothing both concatenate to "", so a null
@@ -810,89 +810,89 @@ Public Class bFlDSIQPattern
                 ' string form.
                 If vStartingDate & "" <> Me.StartingDate & "" Then
                     Me.bDataChanged = True
-                    Call objHist.AddChanges(c_ChangeId, Me.iBatchID, "FLDSIQRatePattern", "StartingDate", CStr(vStartingDate & ""), CStr("Old Starting Date : " & vStartingDate & ""), CStr(Me.StartingDate & ""), CStr("New Starting Date : " & Me.StartingDate & ""), Me.FLDSIQType, 0, vOpMode, Me.Operator_Renamed, , , CorrectedNode, Me.StartingDate, Me.FLDSIQType)
+                    Call objHist.AddChanges(c_ChangeId, Me.iBatchID, "FLDSIQRatePattern", "StartingDate", CStr(vStartingDate & ""), CStr("Old Starting Date : " & vStartingDate & ""), CStr(Me.StartingDate & ""), CStr("New Starting Date : " & Me.StartingDate & ""), Me.FLDSIQType, 0, vOpMode, Me.Operator_Renamed, 0, 0, CorrectedNode, Me.StartingDate, Me.FLDSIQType, 0)
                 End If
 
                 If vEndingDate & "" <> Me.EndingDate & "" Then
                     Me.bDataChanged = True
-                    Call objHist.AddChanges(c_ChangeId, Me.iBatchID, "FLDSIQRatePattern", "EndingDate", CStr(vEndingDate & ""), CStr("Old Ending Date : " & vEndingDate & ""), CStr(Me.EndingDate & ""), CStr("New Ending Date : " & Me.EndingDate & ""), Me.FLDSIQType, 0, vOpMode, Me.Operator_Renamed, , , CorrectedNode, Me.StartingDate, Me.FLDSIQType)
+                    Call objHist.AddChanges(c_ChangeId, Me.iBatchID, "FLDSIQRatePattern", "EndingDate", CStr(vEndingDate & ""), CStr("Old Ending Date : " & vEndingDate & ""), CStr(Me.EndingDate & ""), CStr("New Ending Date : " & Me.EndingDate & ""), Me.FLDSIQType, 0, vOpMode, Me.Operator_Renamed, 0, 0, CorrectedNode, Me.StartingDate, Me.FLDSIQType, 0)
                 End If
 
                 If vMinRate <> Me.MinFLDSIQRate Then
                     Me.bDataChanged = True
-                    Call objHist.AddChanges(c_ChangeId, Me.iBatchID, "FLDSIQRatePattern", "MinRate", CStr(vMinRate) & "", "Old Min FLDSIQRate : " & CStr(vMinRate) & "", CStr(Me.MinFLDSIQRate) & "", "New Min FLDSIQRate : " & CStr(Me.MinFLDSIQRate) & "", Me.FLDSIQType, 0, vOpMode, Me.Operator_Renamed, , , CorrectedNode, Me.StartingDate, Me.FLDSIQType)
+                    Call objHist.AddChanges(c_ChangeId, Me.iBatchID, "FLDSIQRatePattern", "MinRate", CStr(vMinRate) & "", "Old Min FLDSIQRate : " & CStr(vMinRate) & "", CStr(Me.MinFLDSIQRate) & "", "New Min FLDSIQRate : " & CStr(Me.MinFLDSIQRate) & "", Me.FLDSIQType, 0, vOpMode, Me.Operator_Renamed, 0, 0, CorrectedNode, Me.StartingDate, Me.FLDSIQType, 0)
                 End If
 
                 If vMaxRate <> Me.MaxFLDSIQRate Then
                     Me.bDataChanged = True
-                    Call objHist.AddChanges(c_ChangeId, Me.iBatchID, "FLDSIQRatePattern", "MaxRate", CStr(vMaxRate) & "", "Old Max FLDSIQRate : " & CStr(vMaxRate) & "", CStr(Me.MaxFLDSIQRate) & "", "New Max FLDSIQRate : " & CStr(Me.MaxFLDSIQRate) & "", Me.FLDSIQType, 0, vOpMode, Me.Operator_Renamed, , , CorrectedNode, Me.StartingDate, Me.FLDSIQType)
+                    Call objHist.AddChanges(c_ChangeId, Me.iBatchID, "FLDSIQRatePattern", "MaxRate", CStr(vMaxRate) & "", "Old Max FLDSIQRate : " & CStr(vMaxRate) & "", CStr(Me.MaxFLDSIQRate) & "", "New Max FLDSIQRate : " & CStr(Me.MaxFLDSIQRate) & "", Me.FLDSIQType, 0, vOpMode, Me.Operator_Renamed, 0, 0, CorrectedNode, Me.StartingDate, Me.FLDSIQType, 0)
                 End If
 
                 If vEffectiveDate & "" <> Me.EffectiveDate & "" Then
                     Me.bDataChanged = True
-                    Call objHist.AddChanges(c_ChangeId, Me.iBatchID, "FLDSIQRatePattern", "EffectiveDate", CStr(vEffectiveDate & ""), CStr("Old Effective Date : " & vEffectiveDate & ""), CStr(Me.EffectiveDate & ""), CStr("New Effective Date : " & Me.EffectiveDate & ""), Me.FLDSIQType, 0, vOpMode, Me.Operator_Renamed, , , CorrectedNode, Me.StartingDate, Me.FLDSIQType)
+                    Call objHist.AddChanges(c_ChangeId, Me.iBatchID, "FLDSIQRatePattern", "EffectiveDate", CStr(vEffectiveDate & ""), CStr("Old Effective Date : " & vEffectiveDate & ""), CStr(Me.EffectiveDate & ""), CStr("New Effective Date : " & Me.EffectiveDate & ""), Me.FLDSIQType, 0, vOpMode, Me.Operator_Renamed, 0, 0, CorrectedNode, Me.StartingDate, Me.FLDSIQType, 0)
                 End If
 
                 If vClearDate & "" <> Me.ClearDate & "" Then
                     Me.bDataChanged = True
-                    Call objHist.AddChanges(c_ChangeId, Me.iBatchID, "FLDSIQRatePattern", "ClearDate", CStr(vClearDate & ""), CStr("Old Clear Date : " & vClearDate & ""), CStr(Me.ClearDate & ""), CStr("New Clear Date : " & Me.ClearDate & ""), Me.FLDSIQType, 0, vOpMode, Me.Operator_Renamed, , , CorrectedNode, Me.StartingDate, Me.FLDSIQType)
+                    Call objHist.AddChanges(c_ChangeId, Me.iBatchID, "FLDSIQRatePattern", "ClearDate", CStr(vClearDate & ""), CStr("Old Clear Date : " & vClearDate & ""), CStr(Me.ClearDate & ""), CStr("New Clear Date : " & Me.ClearDate & ""), Me.FLDSIQType, 0, vOpMode, Me.Operator_Renamed, 0, 0, CorrectedNode, Me.StartingDate, Me.FLDSIQType, 0)
                 End If
 
                 If vCreateDate & "" <> Me.CreateDate & "" Then
                     Me.bDataChanged = True
-                    Call objHist.AddChanges(c_ChangeId, Me.iBatchID, "FLDSIQRatePattern", "CreateDate", CStr(vCreateDate & ""), CStr("Old Create Date : " & vCreateDate & ""), CStr(Me.CreateDate & ""), CStr("New Create Date : " & Me.CreateDate & ""), Me.FLDSIQType, 0, vOpMode, Me.Operator_Renamed, , , CorrectedNode, Me.StartingDate, Me.FLDSIQType)
+                    Call objHist.AddChanges(c_ChangeId, Me.iBatchID, "FLDSIQRatePattern", "CreateDate", CStr(vCreateDate & ""), CStr("Old Create Date : " & vCreateDate & ""), CStr(Me.CreateDate & ""), CStr("New Create Date : " & Me.CreateDate & ""), Me.FLDSIQType, 0, vOpMode, Me.Operator_Renamed, 0, 0, CorrectedNode, Me.StartingDate, Me.FLDSIQType, 0)
                 End If
 
                 If vOperator <> Me.Operator_Renamed Then
                     Me.bDataChanged = True
-                    Call objHist.AddChanges(c_ChangeId, Me.iBatchID, "FLDSIQRatePattern", "Operator", CStr(vOperator) & "", "Old Operator : " & CStr(vOperator) & "", CStr(Me.Operator_Renamed) & "", "New Operator : " & CStr(Me.Operator_Renamed) & "", Me.FLDSIQType, 0, vOpMode, Me.Operator_Renamed, , , CorrectedNode, Me.StartingDate, Me.FLDSIQType)
+                    Call objHist.AddChanges(c_ChangeId, Me.iBatchID, "FLDSIQRatePattern", "Operator", CStr(vOperator) & "", "Old Operator : " & CStr(vOperator) & "", CStr(Me.Operator_Renamed) & "", "New Operator : " & CStr(Me.Operator_Renamed) & "", Me.FLDSIQType, 0, vOpMode, Me.Operator_Renamed, 0, 0, CorrectedNode, Me.StartingDate, Me.FLDSIQType, 0)
                 End If
 
                 If vSupervisor <> Me.Supervisor Then
                     Me.bDataChanged = True
-                    Call objHist.AddChanges(c_ChangeId, Me.iBatchID, "FLDSIQRatePattern", "Supervisor", CStr(vSupervisor) & "", "Old Supervisor : " & CStr(vSupervisor) & "", CStr(Me.Supervisor) & "", "New Supervisor : " & CStr(Me.Supervisor) & "", Me.FLDSIQType, 0, vOpMode, Me.Operator_Renamed, , , CorrectedNode, Me.StartingDate, Me.FLDSIQType)
+                    Call objHist.AddChanges(c_ChangeId, Me.iBatchID, "FLDSIQRatePattern", "Supervisor", CStr(vSupervisor) & "", "Old Supervisor : " & CStr(vSupervisor) & "", CStr(Me.Supervisor) & "", "New Supervisor : " & CStr(Me.Supervisor) & "", Me.FLDSIQType, 0, vOpMode, Me.Operator_Renamed, 0, 0, CorrectedNode, Me.StartingDate, Me.FLDSIQType, 0)
                 End If
 
                 ' Text fields compare as strings. A null remark loaded as "" matches an empty
                 ' property, so it is not logged.
                 If vRemarks <> Me.Remarks Then
                     Me.bDataChanged = True
-                    Call objHist.AddChanges(c_ChangeId, Me.iBatchID, "FLDSIQRatePattern", "Remarks", CStr(vRemarks) & "", "Old Remarks : " & CStr(vRemarks) & "", CStr(Me.Remarks) & "", "New Remarks : " & CStr(Me.Remarks) & "", Me.FLDSIQType, 0, vOpMode, Me.Operator_Renamed, , , CorrectedNode, Me.StartingDate, Me.FLDSIQType)
+                    Call objHist.AddChanges(c_ChangeId, Me.iBatchID, "FLDSIQRatePattern", "Remarks", CStr(vRemarks) & "", "Old Remarks : " & CStr(vRemarks) & "", CStr(Me.Remarks) & "", "New Remarks : " & CStr(Me.Remarks) & "", Me.FLDSIQType, 0, vOpMode, Me.Operator_Renamed, 0, 0, CorrectedNode, Me.StartingDate, Me.FLDSIQType, 0)
                 End If
 
                 If vCorrectionOperator <> Me.CorrectionOperator Then
                     Me.bDataChanged = True
-                    Call objHist.AddChanges(c_ChangeId, Me.iBatchID, "FLDSIQRatePattern", "CorrectionOperator", CStr(vCorrectionOperator) & "", "Old Correction Operator : " & CStr(vCorrectionOperator) & "", CStr(Me.CorrectionOperator) & "", "New Correction Operator : " & CStr(Me.CorrectionOperator) & "", Me.FLDSIQType, 0, vOpMode, Me.Operator_Renamed, , , CorrectedNode, Me.StartingDate, Me.FLDSIQType)
+                    Call objHist.AddChanges(c_ChangeId, Me.iBatchID, "FLDSIQRatePattern", "CorrectionOperator", CStr(vCorrectionOperator) & "", "Old Correction Operator : " & CStr(vCorrectionOperator) & "", CStr(Me.CorrectionOperator) & "", "New Correction Operator : " & CStr(Me.CorrectionOperator) & "", Me.FLDSIQType, 0, vOpMode, Me.Operator_Renamed, 0, 0, CorrectedNode, Me.StartingDate, Me.FLDSIQType, 0)
                 End If
 
                 If vCorrectionSupervisor <> Me.CorrectionSupervisor Then
                     Me.bDataChanged = True
-                    Call objHist.AddChanges(c_ChangeId, Me.iBatchID, "FLDSIQRatePattern", "CorrectionSupervisor", CStr(vCorrectionSupervisor) & "", "Old Correction Supervisor : " & CStr(vCorrectionSupervisor) & "", CStr(Me.CorrectionSupervisor) & "", "New Correction Supervisor : " & CStr(Me.CorrectionSupervisor) & "", Me.FLDSIQType, 0, vOpMode, Me.Operator_Renamed, , , CorrectedNode, Me.StartingDate, Me.FLDSIQType)
+                    Call objHist.AddChanges(c_ChangeId, Me.iBatchID, "FLDSIQRatePattern", "CorrectionSupervisor", CStr(vCorrectionSupervisor) & "", "Old Correction Supervisor : " & CStr(vCorrectionSupervisor) & "", CStr(Me.CorrectionSupervisor) & "", "New Correction Supervisor : " & CStr(Me.CorrectionSupervisor) & "", Me.FLDSIQType, 0, vOpMode, Me.Operator_Renamed, 0, 0, CorrectedNode, Me.StartingDate, Me.FLDSIQType, 0)
                 End If
 
                 If vCorrectionDate & "" <> Me.CorrectionDate & "" Then
                     Me.bDataChanged = True
-                    Call objHist.AddChanges(c_ChangeId, Me.iBatchID, "FLDSIQRatePattern", "CorrectionDate", CStr(vCorrectionDate & ""), CStr("Old Correction Date : " & vCorrectionDate & ""), CStr(Me.CorrectionDate & ""), CStr("New Correction Date : " & Me.CorrectionDate & ""), Me.FLDSIQType, 0, vOpMode, Me.Operator_Renamed, , , CorrectedNode, Me.StartingDate, Me.FLDSIQType)
+                    Call objHist.AddChanges(c_ChangeId, Me.iBatchID, "FLDSIQRatePattern", "CorrectionDate", CStr(vCorrectionDate & ""), CStr("Old Correction Date : " & vCorrectionDate & ""), CStr(Me.CorrectionDate & ""), CStr("New Correction Date : " & Me.CorrectionDate & ""), Me.FLDSIQType, 0, vOpMode, Me.Operator_Renamed, 0, 0, CorrectedNode, Me.StartingDate, Me.FLDSIQType, 0)
                 End If
 
                 If vCorrectionRemark <> Me.CorrectionRemark Then
                     Me.bDataChanged = True
-                    Call objHist.AddChanges(c_ChangeId, Me.iBatchID, "FLDSIQRatePattern", "CorrectionRemark", CStr(vCorrectionRemark) & "", "Old Correction Remark : " & CStr(vCorrectionRemark) & "", CStr(Me.CorrectionRemark) & "", "New Correction Remark : " & CStr(Me.CorrectionRemark) & "", Me.FLDSIQType, 0, vOpMode, Me.Operator_Renamed, , , CorrectedNode, Me.StartingDate, Me.FLDSIQType)
+                    Call objHist.AddChanges(c_ChangeId, Me.iBatchID, "FLDSIQRatePattern", "CorrectionRemark", CStr(vCorrectionRemark) & "", "Old Correction Remark : " & CStr(vCorrectionRemark) & "", CStr(Me.CorrectionRemark) & "", "New Correction Remark : " & CStr(Me.CorrectionRemark) & "", Me.FLDSIQType, 0, vOpMode, Me.Operator_Renamed, 0, 0, CorrectedNode, Me.StartingDate, Me.FLDSIQType, 0)
                 End If
 
                 If vAuthorised <> Me.Authorised Then
                     Me.bDataChanged = True
-                    Call objHist.AddChanges(c_ChangeId, Me.iBatchID, "FLDSIQRatePattern", "Authorised", CStr(vAuthorised) & "", "Old Authorised : " & CStr(vAuthorised) & "", CStr(Me.Authorised) & "", "New Authorised : " & CStr(Me.Authorised) & "", Me.FLDSIQType, 0, vOpMode, Me.Operator_Renamed, , , CorrectedNode, Me.StartingDate, Me.FLDSIQType)
+                    Call objHist.AddChanges(c_ChangeId, Me.iBatchID, "FLDSIQRatePattern", "Authorised", CStr(vAuthorised) & "", "Old Authorised : " & CStr(vAuthorised) & "", CStr(Me.Authorised) & "", "New Authorised : " & CStr(Me.Authorised) & "", Me.FLDSIQType, 0, vOpMode, Me.Operator_Renamed, 0, 0, CorrectedNode, Me.StartingDate, Me.FLDSIQType, 0)
                 End If
 
                 If vStatus <> Me.Status Then
                     Me.bDataChanged = True
-                    Call objHist.AddChanges(c_ChangeId, Me.iBatchID, "FLDSIQRatePattern", "Status", CStr(vStatus) & "", "Old Status : " & CStr(vStatus) & "", CStr(Me.Status) & "", "New Status : " & CStr(Me.Status) & "", Me.FLDSIQType, 0, vOpMode, Me.Operator_Renamed, , , CorrectedNode, Me.StartingDate, Me.FLDSIQType)
+                    Call objHist.AddChanges(c_ChangeId, Me.iBatchID, "FLDSIQRatePattern", "Status", CStr(vStatus) & "", "Old Status : " & CStr(vStatus) & "", CStr(Me.Status) & "", "New Status : " & CStr(Me.Status) & "", Me.FLDSIQType, 0, vOpMode, Me.Operator_Renamed, 0, 0, CorrectedNode, Me.StartingDate, Me.FLDSIQType, 0)
                 End If
 
                 If vDescription <> Me.Description Then
                     Me.bDataChanged = True
-                    Call objHist.AddChanges(c_ChangeId, Me.iBatchID, "FLDSIQRatePattern", "Description", CStr(vDescription) & "", "Old Description : " & CStr(vDescription) & "", CStr(Me.Description) & "", "New Description : " & CStr(Me.Description) & "", Me.FLDSIQType, 0, vOpMode, Me.Operator_Renamed, , , CorrectedNode, Me.StartingDate, Me.FLDSIQType)
+                    Call objHist.AddChanges(c_ChangeId, Me.iBatchID, "FLDSIQRatePattern", "Description", CStr(vDescription) & "", "Old Description : " & CStr(vDescription) & "", CStr(Me.Description) & "", "New Description : " & CStr(Me.Description) & "", Me.FLDSIQType, 0, vOpMode, Me.Operator_Renamed, 0, 0, CorrectedNode, Me.StartingDate, Me.FLDSIQType, 0)
                 End If
 
             End With
