@@ -1,4 +1,4 @@
-Imports iCBSData.Data
+Imports Solroza.Banking.CBS.CBSData
 Imports System.Data.SqlClient
 Imports iCBSBusiness.Common
 Imports iCBSCommon.Functions
