@@ -56,6 +56,7 @@ Partial Public Class bLCMaster
 	Dim mvarTranShipment As Integer
 	Dim mvarDockShipment As Integer
 	Dim mvarTransportMode As String
+	Dim mvarMode As EnumClass.DataUpdateEnum
 	Dim mvarShipmentFrom As Object
 	Dim mvarShipmentTo As Object
 	Dim mvarRemarks As String

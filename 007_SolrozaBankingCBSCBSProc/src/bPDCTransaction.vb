@@ -697,7 +697,7 @@ Public Class bPDCTransaction
                         mvarLoanRecInterest = 0
                         mvarLoanRecCharges = 0
                         mvarLoanRecPenal = 0
-                        setLoanRecValues(AcNo, objPDCDet.Amount, AcType(AcNo))
+                        setLoanRecValues(AcNo, objPDCDet.Amount, gAcType(AcNo))
 
                         .LoanRecPrinciple = Me.mvarLoanRecPrinciple
                         .LoanRecInterest = Me.mvarLoanRecInterest

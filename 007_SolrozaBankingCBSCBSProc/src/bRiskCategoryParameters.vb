@@ -382,7 +382,7 @@ Public Class bRiskCategoryParameters
 
             If dBankParameters.CheckChangeRiskCategory = True Then
 
-                If Me.Item(dblAcno) > 2 Then
+                If Me.gBaseType(dblAcno) > 2 Then
                     If bytVoucherType = 1038 Then
                         Exit Function
                     End If
