@@ -6831,6 +6831,7 @@ Public Class EnumClass
         PtrCommCash
         TellerClosingCashTfr
         VchType_ContraCash
+        ServiceChargesRemIncomeVoucher
     End Enum
 
     Public Enum WanConnectionEnum

@@ -1501,23 +1501,23 @@ Public Class bIBUserMaster
 
             If bReturn = True Then
                 If IsPinChange = True Then
-                    objData.AddInIBPinGenerateHistory(enumUserTypes.IBBank, 0, UserId, strOldPin, strNewPin, PinGeneratedDateTime, mvarWorkingDate, PinGeneratedOpr, mvarTerminalID, mvarClientIP)
+                    objData.AddInIBPinGenerateHistory(EnumClass.enumUserTypes.IBBank, 0, UserId, strOldPin, strNewPin, PinGeneratedDateTime, mvarWorkingDate, PinGeneratedOpr, mvarTerminalID, mvarClientIP)
                 End If
                 If IsTPinChange = True Then
-                    objData.AddInIBPinGenerateHistory(enumPinTypes.TrnPin, 0, UserId, strOldTrnPin, strNewTrnPin, TPinGeneratedDateTime, mvarWorkingDate, TPinGeneratedOpr, mvarTerminalID, mvarClientIP)
+                    objData.AddInIBPinGenerateHistory(EnumClass.enumPinTypes.TrnPin, 0, UserId, strOldTrnPin, strNewTrnPin, TPinGeneratedDateTime, mvarWorkingDate, TPinGeneratedOpr, mvarTerminalID, mvarClientIP)
                 End If
                 If IsTPin2Change = True Then
-                    objData.AddInIBPinGenerateHistory(enumPinTypes.TrnPin2, 0, UserId, strOldTrnPin2, strNewTrnPin2, TPin2GeneratedDateTime, mvarWorkingDate, TPin2GeneratedOpr, mvarTerminalID, mvarClientIP)
+                    objData.AddInIBPinGenerateHistory(EnumClass.enumPinTypes.TrnPin2, 0, UserId, strOldTrnPin2, strNewTrnPin2, TPin2GeneratedDateTime, mvarWorkingDate, TPin2GeneratedOpr, mvarTerminalID, mvarClientIP)
                 End If
                 If IsMobPinChange = True Then
-                    objData.AddInIBPinGenerateHistory(enumPinTypes.MobBankPin, 0, UserId, strOldMobPin, strNewMobPin, MobPinGeneratedDateTime, mvarWorkingDate, MobPinGeneratedOpr, mvarTerminalID, mvarClientIP)
+                    objData.AddInIBPinGenerateHistory(EnumClass.enumPinTypes.MobBankPin, 0, UserId, strOldMobPin, strNewMobPin, MobPinGeneratedDateTime, mvarWorkingDate, MobPinGeneratedOpr, mvarTerminalID, mvarClientIP)
                 End If
                 If IsMobTPinChange = True Then
-                    objData.AddInIBPinGenerateHistory(enumPinTypes.MobTrnPin1, 0, UserId, strOldMobTrnPin1, strNewMobTrnPin1, MobTPinGeneratedDateTime, mvarWorkingDate, MobTPinGeneratedOpr, mvarTerminalID, mvarClientIP)
+                    objData.AddInIBPinGenerateHistory(EnumClass.enumPinTypes.MobTrnPin1, 0, UserId, strOldMobTrnPin1, strNewMobTrnPin1, MobTPinGeneratedDateTime, mvarWorkingDate, MobTPinGeneratedOpr, mvarTerminalID, mvarClientIP)
                 End If
 
                 If IsMobTPin2Change = True Then
-                    objData.AddInIBPinGenerateHistory(enumPinTypes.MobTrnPin2, 0, UserId, strOldMobTrnPin2, strNewMobTrnPin2, MobTPin2GeneratedDateTime, mvarWorkingDate, MobTPin2GeneratedOpr, mvarTerminalID, mvarClientIP)
+                    objData.AddInIBPinGenerateHistory(EnumClass.enumPinTypes.MobTrnPin2, 0, UserId, strOldMobTrnPin2, strNewMobTrnPin2, MobTPin2GeneratedDateTime, mvarWorkingDate, MobTPin2GeneratedOpr, mvarTerminalID, mvarClientIP)
                 End If
             End If
             objData = Nothing
@@ -1640,7 +1640,7 @@ Public Class bIBUserMaster
                                        Optional ByVal pMobNo As String = "",
                                        Optional ByVal pProviderId As Short = 0,
                                        Optional ByVal pSMSPwdRequired As Short = 0,
-                                       Optional ByVal pEBankAllowed As Short = enumEBankAvailability.Allowed,
+                                       Optional ByVal pEBankAllowed As Short = EnumClass.enumEBankAvailability.Allowed,
                                        Optional ByVal pThumbImpressionReq As Short = EnumClass.YesNoEnum.Yes,
                                        Optional ByVal pSecurityQuestionReq As Short = EnumClass.YesNoEnum.Yes,
                                        Optional ByVal pImageCaptchaReq As Short = EnumClass.YesNoEnum.Yes,

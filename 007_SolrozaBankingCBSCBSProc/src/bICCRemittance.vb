@@ -938,10 +938,10 @@ Partial Public Class bICCRemittance
                 ' The detail's base type decides whether the bill is handled as ICC (RecType 1) or
                 ' IBC (RecType 2).
                 Select Case tmpItem.BaseType
-                    Case iBase.enuICC
+                    Case EnumClass.iBase.enuICC
                         TempObj = mTmpICCObj
                         RecType = 1
-                    Case iBase.enuIBC
+                    Case EnumClass.iBase.enuIBC
                         TempObj = mTmpIBCObj
                         RecType = 2
                 End Select
@@ -1096,10 +1096,10 @@ Partial Public Class bICCRemittance
                 Dim tmpItem As iICCRemDtl
                 tmpItem = vColOrgBatch.Item(ItemCount)
                 Select Case tmpItem.BaseType
-                    Case iBase.enuICC
+                    Case EnumClass.iBase.enuICC
                         TempObj = mTmpICCObj
                         RecType = 1
-                    Case iBase.enuIBC
+                    Case EnumClass.iBase.enuIBC
                         TempObj = mTmpIBCObj
                         RecType = 2
                 End Select
@@ -1205,7 +1205,7 @@ Partial Public Class bICCRemittance
                             IsValid = False
                         End If
                     Case vcRecBankersChq, vcRecByAdvice, vcRecSelfDraf
-                        If ((basConst.GetBankNature() = 17) AndAlso ((BillType = 54) OrElse (BillType = 55))) = False Then
+                        If ((GetBankNature() = 17) AndAlso ((BillType = 54) OrElse (BillType = 55))) = False Then
                             If (fIsValidBranch(sendbranchcode) = False) Then
                                 ErrorStr &= GetBusinessMessage(BusinessResource.CommonResource, "Msg0923") & "|"
                                 IsValid = False
@@ -1315,14 +1315,14 @@ Partial Public Class bICCRemittance
             With mBillsCtrl
                 If (.GetRecord(pBillCtrlCode) = True) Then
                     Select Case .BaseType
-                        Case iBase.enuICC
+                        Case EnumClass.iBase.enuICC
                             mTmpICCObj = New bicc
                             TempObj = mTmpICCObj
                             ' The operation type is set before the bill is read, and
                             ' AllowRemittance is judged under it.
                             TempObj.OperationType = EnumClass.EnICCOperationType.enuAuthorise
                             RecType = 1
-                        Case iBase.enuIBC
+                        Case EnumClass.iBase.enuIBC
                             mTmpIBCObj = New bibc
                             TempObj = mTmpIBCObj
                             TempObj.OperationType = EnumClass.EnIBcOperationType.enuAuthorise

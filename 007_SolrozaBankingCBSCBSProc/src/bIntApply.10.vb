@@ -296,7 +296,7 @@ Partial Public Class bIntApply
         'TODAtInt = 1 means today is the time deposit maturity date and in this case Td will be kelp in maturity date for this we have to genetare tod on 
         ' today only and add the number of days after maturity
         Try
-            mBaseTypeEnum = get_gBaseType(pAcno)
+            mBaseTypeEnum = gBaseType(pAcno)
             If mBaseTypeEnum = BaseTypeEnum.eCurrentAccount Then
                 objAccounts = New bAccounts
                 With objAccounts

@@ -25,7 +25,7 @@ Partial Public Class bIntApply
             Dim myrow() As DataRow
             Dim dAcType As Solroza.Banking.CBS.CBSData.dAccountType
 
-            myBankNature = basConst.GetBankNature
+            myBankNature = GetBankNature
             objDInt = New Solroza.Banking.CBS.CBSData.dIntCalc
 
             Dim pLastWorkingDate As Date

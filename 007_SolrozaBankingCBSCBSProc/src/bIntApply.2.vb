@@ -11,7 +11,7 @@ Partial Public Class bIntApply
     Public Function fBrAcTypeWise(ByVal pFromAcType As Integer, ByVal pToAcType As Integer, Optional ByVal pCurrencyCode As String = "", Optional ByVal blnCallFromDayBeginForLoanInt As Boolean = False, Optional ByVal pWorkingDate As DateTime = #12:00:00 AM#, Optional ByVal pLastWorkDate As DateTime = #12:00:00 AM#)
         Dim strMsg As String = ""
         Try
-            Dim bankNature As BankNatureEnum = basConst.GetBankNature()
+            Dim bankNature As BankNatureEnum = GetBankNature()
             Dim pDateTime As DateTime
             Dim BatchNumber As Integer
             Dim strTODMsg As String

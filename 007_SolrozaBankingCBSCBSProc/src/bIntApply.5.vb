@@ -35,7 +35,7 @@ Partial Public Class bIntApply
                     vnDTCrDr = EnumClass.CrDrEnum.Credit
                     vsDTParticular = "Accumulated Cr. Int. "
                     vnDTAcNo = rsAc.Item(i).Item("AcNo")
-                    vnDTTrnType = AccountTrnTypeEnum.Accumulated
+                    vnDTTrnType = EnumClass.AccountTrnTypeEnum.Accumulated
                     vnDTBrCode = rsAc.Item(i).Item("BranchCode")
                     vnDTVchType = EnumClass.VoucherTypeEnum.InterestAccrued
                     sSaveDailyTrn()
@@ -136,7 +136,7 @@ Partial Public Class bIntApply
                         vnDTCrDr = EnumClass.CrDrEnum.Debit
                         vsDTParticular = "Normal Dr. Interest Apply Voucher"
                         vnDTAcNo = drAcMst("AcNo")
-                        vnDTTrnType = AccountTrnTypeEnum.Accumulated
+                        vnDTTrnType = EnumClass.AccountTrnTypeEnum.Accumulated
                         vnDTBrCode = drAcMst("BranchCode")
                         vnDTVchType = EnumClass.VoucherTypeEnum.RecordedInt
 
@@ -148,7 +148,7 @@ Partial Public Class bIntApply
 
                         vnDTCrDr = EnumClass.CrDrEnum.Credit
                         vnDTAcNo = drAcType("InterestReceivedAccount")
-                        vnDTTrnType = AccountTrnTypeEnum.Accumulated
+                        vnDTTrnType = EnumClass.AccountTrnTypeEnum.Accumulated
                         vnDTBrCode = drAcMst("BranchCode")
                         vnDTVchType = EnumClass.VoucherTypeEnum.PayChq 'Payment
                         ' This jumps past the credit leg to the interest received account. Control
@@ -188,7 +188,7 @@ skippingmsg:
                         End If
                         vnDTCrDr = EnumClass.CrDrEnum.Debit
                         vnDTAcNo = drAcMst("AcNo")
-                        vnDTTrnType = AccountTrnTypeEnum.Interest
+                        vnDTTrnType = EnumClass.AccountTrnTypeEnum.Interest
                         vnDTBrCode = drAcMst("BranchCode")
                         vnDTVchType = 1012
 
@@ -222,7 +222,7 @@ skippingmsg:
                             End If
                             vnDTCrDr = EnumClass.CrDrEnum.Debit
                             vnDTAcNo = drAcMst("AcNo")
-                            vnDTTrnType = AccountTrnTypeEnum.Interest
+                            vnDTTrnType = EnumClass.AccountTrnTypeEnum.Interest
                             vnDTBrCode = drAcMst("BranchCode")
                             vnDTVchType = 1012
 
@@ -241,7 +241,7 @@ skippingmsg:
                             ' leaves 100 for penal interest. vnDrapprecamt is then overwritten
                             ' with the penal share.
                             If darac And (npTurnOver - vnDrapprecamt) > 0 And drAcMst("Basetype") = 5 Then
-                                vnDTTrnType = AccountTrnTypeEnum.Accumulated
+                                vnDTTrnType = EnumClass.AccountTrnTypeEnum.Accumulated
                                 If Val(drAcMst("PenalInterest").ToString) > npTurnOver - vnDrapprecamt Then
                                     vnDrapprecamt = npTurnOver - vnDrapprecamt
                                     drAcMst("PenalInterest") = drAcMst("PenalInterest") - vnDrapprecamt
@@ -290,7 +290,7 @@ skippingmsgagain:           vnDTAmount = IIf(IsDBNull(drAcMst("PenalInterest")),
                             vsDTParticular = "Penal Ind7 Interest"
                             If mBankNature = EnumClass.BankNatureEnum.CoopBank Then vsDTParticular = "Extra Interest"
                             vnDTAcNo = drAcMst("AcNo")
-                            vnDTTrnType = AccountTrnTypeEnum.Interest
+                            vnDTTrnType = EnumClass.AccountTrnTypeEnum.Interest
                             vnDTBrCode = drAcMst("BranchCode")
                             vnDTVchType = 1012
 

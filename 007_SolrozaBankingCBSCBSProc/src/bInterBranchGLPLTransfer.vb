@@ -490,7 +490,7 @@ Public Class bInterBranchGLPLTransfer
             ' For a new record, the layout is fetched with key -1 and a blank row is added. FillRs
             ' writes to Rows(0), so this only works when that fetch returns no rows. It also means
             ' FillProperties is skipped and the caller's property values reach FillRs.
-            If (rsMain Is Nothing) Or UpdateMode = UpdateAsNew Then
+            If (rsMain Is Nothing) Or UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 GetRecord(-1)
                 NewRecord = rsMain.NewRow

@@ -995,7 +995,7 @@ Public Class bLien
                     End If
 
                     Select Case .BaseType
-                        Case 11 And (basConst.GetBankNature <> 20) And ((ConfigurationManager.AppSettings("BankShortName") & "").ToUpper <> "VALVATIA")
+                        Case 11 And (GetBankNature <> 20) And ((ConfigurationManager.AppSettings("BankShortName") & "").ToUpper <> "VALVATIA")
                             IsValidRefAcno = False
                             ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg1021") & "|"
                         Case 6

@@ -224,7 +224,7 @@ Exit_Part:
             If objACNew.GetRecord(pAcNo, Nothing, 0, 0.0F, True, True) Then
                 DispAcAlpha = objACNew.AccountType.AlphaCode
                 DispAcCurrency = objACNew.CurrencyCode
-                If Not ((objACNew.BaseType = 2 And basConst.GetBankNature = Enums.EnumClass.BankNatureEnum.Commercial) Or objACNew.BaseType = 3 Or objACNew.BaseType = 4 Or objACNew.BaseType = 5) Then
+                If Not ((objACNew.BaseType = 2 And GetBankNature = Enums.EnumClass.BankNatureEnum.Commercial) Or objACNew.BaseType = 3 Or objACNew.BaseType = 4 Or objACNew.BaseType = 5) Then
                     IsValidAccount = False
                     ErrorStr += GetBusinessMessage(BusinessResource.CommonResource, "Msg0992") & "|"
                 Else
@@ -314,7 +314,7 @@ Exit_Part:
                 Else
                     bInsuranceReqd = False
                 End If
-                If dbStatistics.BaseCode = enumBaseRBI.Clean Then
+                If dbStatistics.BaseCode = EnumClass.enumBaseRBI.Clean Then
                     IsCleanSecurity = True
                 End If
             End If

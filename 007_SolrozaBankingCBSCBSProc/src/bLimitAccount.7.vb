@@ -162,7 +162,7 @@ Partial Public Class bLimitAccount
 
             ' Review dates are compared only when GetBankNature returns 11 or 20. For any
             ' other result, changes to ReviewDate and NextReviewDate never reach the history.
-            If basConst.GetBankNature() = 11 OrElse basConst.GetBankNature() = 20 Then
+            If GetBankNature() = 11 OrElse GetBankNature() = 20 Then
                 If Not CompareDate(rsTmp("ReviewDate"), ReviewDate) Then
                     ObjHistory.AddChanges(BranchCode, HistorySerial, "LimitAccount", "ReviewDate", rsTmp("ReviewDate") & "", "Old Review Date:" & rsTmp("ReviewDate"), ReviewDate, "New Review Date:" & ReviewDate, Acno, 0, ValueDate, CorrOpr, 0, 0, 0, DBNull.Value, Acno, LimitNumber, Nothing, Nothing)
                 End If

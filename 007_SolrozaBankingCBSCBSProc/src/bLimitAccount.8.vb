@@ -34,7 +34,7 @@ Partial Public Class bLimitAccount
                         'Close SecurityData
                         SecurityDataDisplayList1 = GetSecurityDataDispList(pdblAcNo, Val(rRow("limitnumber") & ""))
 
-                        UpdateSecurityMaster1(get_gBranchCode(pdblAcNo), pdblAcNo, Val(rRow("limitnumber") & ""), eStatus.Closed)
+                        UpdateSecurityMaster1(gBranchCode(pdblAcNo), pdblAcNo, Val(rRow("limitnumber") & ""), eStatus.Closed)
                     Next rRow
                 End With
                 With dtMaster

@@ -1079,7 +1079,7 @@ Public Class bLoanDetails
                     If RepaySch.InstalmentType = 0 Then
                         ' UBI loans, and BGB loans being inserted, keep the amounts already in the
                         ' collection.
-                        If Not (basConst.GetBankNature = BankNatureEnum.UBI Or (UpdateMode = DataUpdateEnum.Insert AndAlso basConst.GetBankNature = BankNatureEnum.BGB)) Then
+                        If Not (GetBankNature = BankNatureEnum.UBI Or (UpdateMode = DataUpdateEnum.Insert AndAlso GetBankNature = BankNatureEnum.BGB)) Then
                             RepaySch.Amount = InstalmentAmount
 
                             ' The first instalment keeps its own amount when it equals the first
@@ -1906,7 +1906,7 @@ Public Class bLoanDetails
             ' the value 1 switches instalment dates to RegionCalendar arithmetic.
             Integer.TryParse(String.Concat(System.Configuration.ConfigurationManager.AppSettings("RegionCalendar"), ""), intRegionCalendar)
 
-            Dim intBankNature As BankNatureEnum = basConst.GetBankNature()
+            Dim intBankNature As BankNatureEnum = GetBankNature()
 
             GenerateNewSchd = True
             Dim dtPostingdate

@@ -236,7 +236,7 @@ Public Class bLoanRebate
 				.BranchCode = mvarBranchCode
 				.TrnDate = mvarCalcDate
 				.CrDr = mCrDR
-				.AcType = GetAcType(mAcno)
+				.AcType = gAcType(mAcno)
 				.TrnType = ModuleTypesEnum.Loans
 				.Particulars = mParticulars
 				.EntryNode = mTerminalId

@@ -21,7 +21,7 @@ Partial Public Class bNpaCal
         Dim NpaPrincipalDrAc As Double
         Dim oDailyTrn As bDailyTransactions
         Try
-            mAcType = GetAcType(pAcno)
+            mAcType = gAcType(pAcno)
 
             oAcType = New bAccountType
             ' If the account type record is not found, all four accounts stay 0, both voucher
@@ -54,7 +54,7 @@ Partial Public Class bNpaCal
                     End If
                     .TrnType = EnumTransactionType.TransferCr
                     .Amount = pIntProvAmt
-                    .AcType = GetAcType(NpaIntCrAc)
+                    .AcType = gAcType(NpaIntCrAc)
                     .VoucherType = VoucherTypesEnum.Transfer
                     .VoucherTakenFrom = ModuleTypesEnum.DayEnd
                     If pIsRevVch = True Then
@@ -80,7 +80,7 @@ Partial Public Class bNpaCal
                         If pIsRevVch = True Then
                             .CrDr = 3
                         End If
-                        .AcType = GetAcType(.AcNo)
+                        .AcType = gAcType(.AcNo)
                         .TrnProcessType = TransProcessEnum.DayEndProcess
                         If .InsertUpdateRecord(DataUpdateEnum.Insert) = True Then
 
@@ -102,7 +102,7 @@ Partial Public Class bNpaCal
                     End If
                     .TrnType = EnumTransactionType.TransferCr
                     .Amount = pPrinProvAmt
-                    .AcType = GetAcType(NpaPrincipalCrAc)
+                    .AcType = gAcType(NpaPrincipalCrAc)
                     If pIsRevVch = True Then
                         .Particulars = "NPA Principal Provision Reversal Against A/c# " & pAcno
                     Else
@@ -123,7 +123,7 @@ Partial Public Class bNpaCal
                         If pIsRevVch = True Then
                             .CrDr = 3
                         End If
-                        .AcType = GetAcType(.AcNo)
+                        .AcType = gAcType(.AcNo)
                         .TrnProcessType = TransProcessEnum.DayEndProcess
                         If .InsertUpdateRecord(DataUpdateEnum.Insert) = True Then
 
@@ -152,7 +152,7 @@ Partial Public Class bNpaCal
         Dim mOrgAcType As Integer
         Dim mAcType As Integer
         Try
-            mOrgAcType = GetAcType(pAcno)
+            mOrgAcType = gAcType(pAcno)
             mAcType = pNPAAcType
             ' An NPA type of 0 means it is taken from the loan's own account type. If that type
             ' has no NPA type either, its configured NpaInterestProvisionCr account is returned as
@@ -272,7 +272,7 @@ ExitProc:
             ' returns False without posting.
             If odBankParameters.GetNPAIntVchGenReq = 0 Then
 
-                reader = oAcType.GetRecord(GetAcType(pAcno), pCurrencyCode)
+                reader = oAcType.GetRecord(gAcType(pAcno), pCurrencyCode)
                 If reader.Rows.Count = 0 Then
                     pOutErrStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg1080") + "|"
                     Return False
@@ -292,7 +292,7 @@ ExitProc:
                     .AcNo = pAcno
                     .BranchCode = CInt(gBranchCode(pAcno))
                     .TrnDate = pWorkingDate
-                    .AcType = GetAcType(pAcno)
+                    .AcType = gAcType(pAcno)
                     .TrnType = EnumTransactionType.Int7Effect
                     .Amount = pIntInd7Amt
                     .Particulars = "Int7 Interest Party Effect"
@@ -318,7 +318,7 @@ ExitProc:
                             If oAccount > 0 Then
 
                                 .AcNo = oAccount
-                                .AcType = GetAcType(oAccount)
+                                .AcType = gAcType(oAccount)
                                 .CrDr = TransactionNatureEnum.Debit
                                 .TrnType = 26
                                 .VoucherType = VoucherTypesEnum.Transfer
@@ -330,7 +330,7 @@ ExitProc:
                             End If
                             If overdraftId > 0 Then
                                 .AcNo = overdraftId
-                                .AcType = GetAcType(overdraftId)
+                                .AcType = gAcType(overdraftId)
                                 .CrDr = TransactionNatureEnum.Credit
                                 .TrnType = EnumTransactionType.Int7Effect
                                 .Amount = pIntInd7Amt
@@ -435,7 +435,7 @@ ExitProc:
                         If IsReversed = 1 Then .CrDr = TransactionNatureEnum.Debit
                         .TrnType = EnumTransactionType.TransferCr
                         .Amount = mIntProvAmt
-                        .AcType = GetAcType(NpaIntCrAc)
+                        .AcType = gAcType(NpaIntCrAc)
                         .VoucherType = VoucherTypesEnum.Transfer
                         .VoucherTakenFrom = ModuleTypesEnum.DayEnd
                         If IsReversed Then
@@ -455,7 +455,7 @@ ExitProc:
                             .AcNo = NpaIntProvDrAc
                             .CrDr = TransactionNatureEnum.Debit
                             If IsReversed = 1 Then .CrDr = TransactionNatureEnum.Credit
-                            .AcType = GetAcType(.AcNo)
+                            .AcType = gAcType(.AcNo)
                             .TrnProcessType = TransProcessEnum.DayEndProcess
                             If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                 ' The row is marked as posted only after both legs are inserted. A
@@ -477,7 +477,7 @@ ExitProc:
                         If IsReversed = 1 Then .CrDr = TransactionNatureEnum.Debit
                         .TrnType = EnumTransactionType.TransferCr
                         .Amount = mIntProvAmt
-                        .AcType = GetAcType(NpaPrincipalCrAc)
+                        .AcType = gAcType(NpaPrincipalCrAc)
                         If IsReversed = 1 Then
                             .Particulars = "NPA Principal Provision Reversal Against A/c# " & mAcNo
                         Else
@@ -496,7 +496,7 @@ ExitProc:
                             .AcNo = NpaPrincipalDrAc
                             .CrDr = TransactionNatureEnum.Debit
                             If IsReversed = 1 Then .CrDr = TransactionNatureEnum.Credit
-                            .AcType = GetAcType(.AcNo)
+                            .AcType = gAcType(.AcNo)
                             .TrnProcessType = TransProcessEnum.DayEndProcess
                             If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                 oNpaCal.UpdateStatusWhileProvVchGen(Autoinc, pWorkingDate, IsReversed, NpaNature)

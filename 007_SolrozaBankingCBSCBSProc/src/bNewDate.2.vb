@@ -161,7 +161,7 @@ Partial Public Class bNewDate
                             ' rate unless the bank nature is 11.
                             If deciRate = 0 Then
                                 deciRate = .InterestRate
-                            ElseIf deciRate > .InterestRate And basConst.GetBankNature <> 11 Then
+                            ElseIf deciRate > .InterestRate And GetBankNature <> 11 Then
                                 deciRate = .InterestRate
                             End If
                             MaturityAmount = .GetMaturity(2, Me(rsMain.Rows(intCount).Item("AcNo")), dblrenewalPamt, .RenewalPeriodMonth, .RenewalPeriodDays, .MaturityDate, MaturityDate, deciRate, objDaily.Accounts.AccountType.CummulativeNoncummulative, objDaily.Accounts.AccountType.InterestRest, False, 0, objDaily.Accounts.CurrencyCode, False, True)
@@ -265,7 +265,7 @@ Partial Public Class bNewDate
                             .OriginalReceiptNo = IIf(IsDBNull(rsMain.Rows(intCount).Item("ReceiptNumber")), "", rsMain.Rows(intCount).Item("ReceiptNumber"))
                             ' Only bank nature 11 keeps the renewal instruction and periods on the
                             ' new deposit.
-                            If basConst.GetBankNature() = 11 Then
+                            If GetBankNature() = 11 Then
                                 .NoOfRenewal = 99
                             Else
                                 .NoOfRenewal = 99   '' 0  REMOVED AS IT IS BLOCKING DEPOSIT RENEWAL

@@ -105,7 +105,7 @@ Partial Public Class bNewDate
                                 BranchCode = CInt(rsMain.Rows(intCount)!BranchCode)
                                 AcNo = objDaily.Accounts.DepositMaster.Acno
                                 DepositNumber = objDaily.Accounts.DepositMaster.DepositNumber
-                                CreditDebit = DebitTransaction
+                                CreditDebit = EnumClass.TransactionNatureEnum.DebitTransaction
                                 TrnType = vbTransferWithin
 
                                 If CaseType = "D" Then
@@ -199,7 +199,7 @@ Partial Public Class bNewDate
                                 AcNo = bLien.LienForAccount
                                 BranchCode = gBranchCode(bLien.LienForAccount)
                                 DepositNumber = 0
-                                CreditDebit = CreditTransaction
+                                CreditDebit = EnumClass.TransactionNatureEnum.CreditTransaction
                                 TrnType = vbTransferWithin
                                 Particulars = "Payment from " & objDaily.Accounts.DepositMaster.Acno & "/" & CStr(objDaily.Accounts.DepositMaster.DepositNumber)
 
@@ -427,7 +427,7 @@ Partial Public Class bNewDate
                     If .GetRecord(rsMain.Rows(pRowNo)!TDLinkAccount, DepositNumber, 0, 0, True, True) Then
                         AcNo = rsMain.Rows(pRowNo)!TDLinkAccount
                         BranchCode = gBranchCode(rsMain.Rows(pRowNo)!TDLinkAccount)
-                        CreditDebit = CreditTransaction
+                        CreditDebit = EnumClass.TransactionNatureEnum.CreditTransaction
                         TrnType = vbTransferWithin
                         Particulars = "Balance Trf From " & rsMain.Rows(pRowNo)!AcNo
                         LedgerNumber = objDaily.Accounts.Ledger
@@ -438,7 +438,7 @@ Partial Public Class bNewDate
                     If .GetRecord(rsMain.Rows(pRowNo)!AcNo, Nothing, 0, 0, True, True) Then
                         AcNo = rsMain.Rows(pRowNo)!AcNo
                         BranchCode = gBranchCode(rsMain.Rows(pRowNo)!AcNo)
-                        CreditDebit = DebitTransaction
+                        CreditDebit = EnumClass.TransactionNatureEnum.DebitTransaction
                         TrnType = vbTransferWithin
                         'Amount : Balance amount to be carried to tdlinked a/c
                         LedgerNumber = .Ledger
@@ -553,7 +553,7 @@ Partial Public Class bNewDate
                                                         Amount = deciSweepCharges
                                                         AcNo = .Rows(intCount)!AcNo
                                                         BranchCode = gBranchCode(.Rows(intCount)!AcNo)
-                                                        CreditDebit = DebitTransaction
+                                                        CreditDebit = EnumClass.TransactionNatureEnum.DebitTransaction
                                                         TrnType = vbTransferWithin
                                                         Particulars = "Sweep charges "
                                                         LedgerNumber = objDaily.Accounts.Ledger
@@ -561,7 +561,7 @@ Partial Public Class bNewDate
                                                         If DailyTransaction(True) Then
                                                             If objDaily.Accounts.GetRecord(dblSweepTo, Nothing, 0, 0, True, True) Then
                                                                 AcNo = dblSweepTo
-                                                                CreditDebit = CreditTransaction
+                                                                CreditDebit = EnumClass.TransactionNatureEnum.CreditTransaction
                                                                 TrnType = vbTransferWithin
                                                                 LedgerNumber = objDaily.Accounts.Ledger
                                                                 Particulars = "Sweep charges from " & .Rows(intCount)!AcNo

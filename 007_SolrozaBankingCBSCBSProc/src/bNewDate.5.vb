@@ -522,7 +522,7 @@ NextRecord:
                         VoucherType = 81
                         TransferBatchNumber = 0
                         TDBatchNumber = 0
-                        Call DailyTransactionNew()
+                        Call DailyTransaction()
 
                         'If There Is Amount To Transfer To Int Gl Account Then.
                         If AccruedInterestDebit <> 0 Then
@@ -550,7 +550,7 @@ NextRecord:
                                 ' The interest payable leg is posted only when that account
                                 ' exists.
                                 If AccountExists Then
-                                    Call DailyTransactionNew()
+                                    Call DailyTransaction()
                                 End If
                             End If
                         End If
@@ -574,7 +574,7 @@ NextRecord:
                         VoucherType = 1
                         'done for GL related voucher sholu be Charged only wehn there is account exist wnameey
                         AccountExists = objDaily.Accounts.IsAccountExists(AcNo)
-                        If AccountExists Then Call DailyTransactionNew()
+                        If AccountExists Then Call DailyTransaction()
                         'Over Due GL Int Updation
                         If AccruedInterestDebit <> 0 Then
                             AcNo = OverDueGLInt
@@ -587,7 +587,7 @@ NextRecord:
                             End If
                             VoucherType = 1
                             AccountExists = objDaily.Accounts.IsAccountExists(AcNo)
-                            If AccountExists Then Call DailyTransactionNew()
+                            If AccountExists Then Call DailyTransaction()
                         End If
                         ' The deposit is read again after the postings, then stamped with
                         ' WorkingDate as its overdue date and saved.

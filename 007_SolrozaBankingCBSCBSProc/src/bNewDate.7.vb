@@ -250,15 +250,15 @@ Partial Public Class bNewDate
         With objFDReprint
             .Acno = pAcno
             .DepositNo = pDepNo
-            .IsAuthorised = EnumAuthorise.Authorised
+            .IsAuthorised = EnumClass.EnumAuthorise.Authorised
             .Remark = "New FD"
-            .Status = EnumAcInfo.Open
+            .Status = EnumClass.EnumAcInfo.Open
             .Operator_Renamed = pOpr
             .Supervisor = pOpr
-            .ReprintFromModule = EnumInstrumentType.DailyTransactions
-            .ReprintCode = EnumInstrumentType.DailyTransactions
+            .ReprintFromModule = EnumClass.EnumInstrumentType.DailyTransactions
+            .ReprintCode = EnumClass.EnumInstrumentType.DailyTransactions
             .TransactionCode = pBranchcode
-            AddFDInPrintQ = .InsertUpdateRecord(EnumDataUpdate.Insert_)
+            AddFDInPrintQ = .InsertUpdateRecord(EnumClass.EnumDataUpdate.Insert_)
         End With
         objFDReprint = Nothing
 
@@ -350,28 +350,28 @@ ERR_PROC:
             .OperationMode = EnumClass.EnumOperationMode.SingleOrAnyOne
             .OperatorID = pOpr
             .Supervisor = pOpr
-            .Status = EnumAcInfo.Allocated
-            .Authorised = EnumAuthorise.NotAuthorised
+            .Status = EnumClass.EnumAcInfo.Allocated
+            .Authorised = EnumClass.EnumAuthorise.NotAuthorised
             ' Every opening stage is marked Completed so the new account needs no further
             ' data-entry screens.
-            .GeneralDetProccess = EnumProcess.Completed
-            .JointProcess = EnumProcess.Completed
-            .SignatoriesProcess = EnumProcess.Completed
-            .NomineesProcess = EnumProcess.Completed
-            .RemarksProcess = EnumProcess.Completed
-            .PowerofAttProcess = EnumProcess.Completed
-            .LimitSecProcess = EnumProcess.Completed
-            .ChargesProcess = EnumProcess.Completed
-            .DrIntProcess = EnumProcess.Completed
-            .CrIntProcess = EnumProcess.Completed
-            .PenalIntProcess = EnumProcess.Completed
-            .PenalIntCalcProcess = EnumProcess.Completed
-            .AgClgIntProcess = EnumProcess.Completed
-            .ProcessOver = EnumProcess.Completed
+            .GeneralDetProccess = EnumClass.EnumProcess.Completed
+            .JointProcess = EnumClass.EnumProcess.Completed
+            .SignatoriesProcess = EnumClass.EnumProcess.Completed
+            .NomineesProcess = EnumClass.EnumProcess.Completed
+            .RemarksProcess = EnumClass.EnumProcess.Completed
+            .PowerofAttProcess = EnumClass.EnumProcess.Completed
+            .LimitSecProcess = EnumClass.EnumProcess.Completed
+            .ChargesProcess = EnumClass.EnumProcess.Completed
+            .DrIntProcess = EnumClass.EnumProcess.Completed
+            .CrIntProcess = EnumClass.EnumProcess.Completed
+            .PenalIntProcess = EnumClass.EnumProcess.Completed
+            .PenalIntCalcProcess = EnumClass.EnumProcess.Completed
+            .AgClgIntProcess = EnumClass.EnumProcess.Completed
+            .ProcessOver = EnumClass.EnumProcess.Completed
 
             .IsNewAcOpenedAuthorisedDirectly = True
 
-            If .InsertUpdateRecord(EnumDataUpdate.Insert_) Then
+            If .InsertUpdateRecord(EnumClass.EnumDataUpdate.Insert_) Then
                 GetNPAInterestCrAc = NpaIntCrAcno
             End If
         End With
@@ -529,7 +529,7 @@ ERR_PROC:
                     .OprRunDate = mvarEntryTime
                     .OprUserId = mvarOperator
 
-                    .InsertUpdateRecord(EnumDataUpdate.Insert_)
+                    .InsertUpdateRecord(EnumClass.EnumDataUpdate.Insert_)
                 End With
             Next
 

@@ -266,7 +266,7 @@ Partial Public Class bNpaCal
                 ' types 3/4 or base type 5 are measured. The zone's indicator for the reason must
                 ' also be DOTRENDATE_INTJV. Because the plain And evaluates both sides, GetRecord
                 ' always runs. Rows with a non-zero StdAssets value are passed over.
-                If objNPARsn.GetRecord(1) And objNPAIndicator.Reason1 = EnumIntIndicator.DOTRENDATE_INTJV Then
+                If objNPARsn.GetRecord(1) And objNPAIndicator.Reason1 = EnumClass.EnumIntIndicator.DOTRENDATE_INTJV Then
                     For i As Integer = 0 To dtReasonList.Rows.Count - 1
                         Dim intStdAssetsFromParam As Integer
                         intStdAssetsFromParam = IIf(IsDBNull(dtReasonList.Rows(i).Item("StdAssets")) = True, 0, dtReasonList.Rows(i)("StdAssets"))
@@ -406,7 +406,7 @@ Partial Public Class bNpaCal
                 ' reason starts from False.
                 blnProvisionApplicable = False
 
-                If objNPARsn.GetRecord(2) And objNPAIndicator.Reason2 = EnumIntIndicator.DOTRENDATE_INTJV Then
+                If objNPARsn.GetRecord(2) And objNPAIndicator.Reason2 = EnumClass.EnumIntIndicator.DOTRENDATE_INTJV Then
                     For i As Integer = 0 To dtReasonList.Rows.Count - 1
                         Dim intStdAssetsFromParam As Integer
                         intStdAssetsFromParam = IIf(IsDBNull(dtReasonList.Rows(i).Item("StdAssets")) = True, 0, dtReasonList.Rows(i)("StdAssets"))
@@ -542,7 +542,7 @@ Partial Public Class bNpaCal
                 End If
                 blnProvisionApplicable = False
 
-                If objNPARsn.GetRecord(3) And objNPAIndicator.Reason3 = EnumIntIndicator.DOTRENDATE_INTJV Then
+                If objNPARsn.GetRecord(3) And objNPAIndicator.Reason3 = EnumClass.EnumIntIndicator.DOTRENDATE_INTJV Then
                     For i As Integer = 0 To dtReasonList.Rows.Count - 1
 
                         Dim intStdAssetsFromParam As Integer
@@ -746,7 +746,7 @@ Partial Public Class bNpaCal
                 End If
                 blnProvisionApplicable = False
 
-                If objNPARsn.GetRecord(4) And objNPAIndicator.Reason4 = EnumIntIndicator.DOTRENDATE_INTJV Then
+                If objNPARsn.GetRecord(4) And objNPAIndicator.Reason4 = EnumClass.EnumIntIndicator.DOTRENDATE_INTJV Then
 
                     ' For SSBL the overdue-interest reason is skipped through AA in two cases:
                     ' getOverdueDays, called with True, reports fewer than 3, or more instalments
@@ -908,7 +908,7 @@ AA:
 
                 blnProvisionApplicable = False
 
-                If objNPARsn.GetRecord(5) And objNPAIndicator.Reason5 = EnumIntIndicator.DOTRENDATE_INTJV Then
+                If objNPARsn.GetRecord(5) And objNPAIndicator.Reason5 = EnumClass.EnumIntIndicator.DOTRENDATE_INTJV Then
                     For i As Integer = 0 To dtReasonList.Rows.Count - 1
 
                         Dim intStdAssetsFromParam As Integer
@@ -1040,7 +1040,7 @@ AA:
 
                 ' Stock renewal is reason 7 in the reason table, but it is gated by the zone's
                 ' Reason6 indicator. It applies only when the account has a stock renewal date.
-                If objNPARsn.GetRecord(7) And objNPAIndicator.Reason6 = EnumIntIndicator.DOTRENDATE_INTJV Then
+                If objNPARsn.GetRecord(7) And objNPAIndicator.Reason6 = EnumClass.EnumIntIndicator.DOTRENDATE_INTJV Then
                     For i As Integer = 0 To dtReasonList.Rows.Count - 1
 
                         Dim intStdAssetsFromParam As Integer
@@ -1170,7 +1170,7 @@ AA:
                 ' This reason tests the receivable ranges rather than the instalment ranges.
                 ' Neither the exemption nor the projection shift is applied to them, and the
                 ' result goes to blnDueInterestChgRec.
-                If objNPARsn.GetRecord(10) And objNPAIndicator.Reason10 = EnumIntIndicator.DOTRENDATE_INTJV Then
+                If objNPARsn.GetRecord(10) And objNPAIndicator.Reason10 = EnumClass.EnumIntIndicator.DOTRENDATE_INTJV Then
                     For i As Integer = 0 To dtReasonList.Rows.Count - 1
 
                         Dim intStdAssetsFromParam As Integer
@@ -1419,7 +1419,7 @@ AA:
             ' Aging on the NPA date runs only for bank natures 20 and 16, and only while the
             ' account's code is above NPA1. For nature 20 it runs after reasons 1 to 11, so it can
             ' only raise the code they reached.
-            If (GetBankNature() = 20 OrElse GetBankNature() = 16) And GetIntegerValue(dtNPAAccount.Rows(0)("NPAcode")) > EnumNPACode.NPA1 AndAlso (objNPARsn.GetRecord(9) And objNPAIndicator.Reason9 = EnumIntIndicator.DOTRENDATE_INTJV) Then
+            If (GetBankNature() = 20 OrElse GetBankNature() = 16) And GetIntegerValue(dtNPAAccount.Rows(0)("NPAcode")) > EnumClass.EnumNPACode.NPA1 AndAlso (objNPARsn.GetRecord(9) And objNPAIndicator.Reason9 = EnumClass.EnumIntIndicator.DOTRENDATE_INTJV) Then
                 For i As Integer = 0 To dtReasonList.Rows.Count - 1
                     If i = 0 Then
                         ' The first parameter row's end range is the width of the first band.
@@ -1674,13 +1674,13 @@ AA:
                         If (ConfigurationManager.AppSettings("bankshortname") & "").ToUpper() = "SSBL" Then
 
                             objAcNo = New dAccountMaster
-                            If NPACode <= EnumNPACode.NPA2 AndAlso intCurrentNPACode > NPACode Then
+                            If NPACode <= EnumClass.EnumNPACode.NPA2 AndAlso intCurrentNPACode > NPACode Then
                                 If dblIntInd7 > 0 Then
                                     GenerateInterestReverseVouchers(pAcno, dblIntInd7, pWorkingDate, pOpr, pEntryNode, "", pCurrencyCode, True)
                                     objAcNo.Updateinterestind7(pAcno, dblIntInd7, True)
                                 End If
                                 objAcNo.UpdateAllowAccessFromOtherBranch(pAcno, True)
-                            ElseIf NPACode > EnumNPACode.NPA2 And intCurrentNPACode <= EnumNPACode.NPA2 Then
+                            ElseIf NPACode > EnumClass.EnumNPACode.NPA2 And intCurrentNPACode <= EnumClass.EnumNPACode.NPA2 Then
                                 objAcNo = New dAccountMaster
                                 If IntInd3PendingSoFar > 0 Then
                                     GenerateInterestReverseVouchers(pAcno, IntInd3PendingSoFar, pWorkingDate, pOpr, pEntryNode, "", pCurrencyCode, False)
@@ -1692,7 +1692,7 @@ AA:
                                 For i As Integer = 0 To dtResult.Rows.Count - 1
                                     ' The account being classified is skipped, and so are the
                                     ' customer's accounts already above NPA2.
-                                    If Not pAcno = GetDoubleValue(dtResult.Rows(i)("acno")) And GetDoubleValue(dtResult.Rows(i)("NPACode")) <= EnumNPACode.NPA2 Then
+                                    If Not pAcno = GetDoubleValue(dtResult.Rows(i)("acno")) And GetDoubleValue(dtResult.Rows(i)("NPACode")) <= EnumClass.EnumNPACode.NPA2 Then
 
                                         MarkCustomerOtherAccount(GetDoubleValue(dtResult.Rows(i)("acno")), pWorkingDate, False, NextPeriod, pOpr, NPACode, intCurrentSubCode, PrevIntIndicator, False, True)
 
@@ -1953,7 +1953,7 @@ AA:
                                 .BaseAmount = IntInd3PendingSoFar
                                 .ProvisionRate = dblNPAProRatedPer
                                 .Provision = Format(IntInd3PendingSoFar * dblNPAProRatedPer / 100, "0.00")
-                                .NpaNature = EnumProvisionType.ProvisionOnInterest
+                                .NpaNature = EnumClass.EnumProvisionType.ProvisionOnInterest
                                 .NetAmount = .Provision
                                 .OperatorID = pOpr
                                 .Status = 2
@@ -2008,7 +2008,7 @@ AA:
                                     .BaseAmount = dblSecuredAmount
                                     .ProvisionRate = dblNPAProRatedAmt
                                     .Provision = Format(dblSecuredAmount * dblNPAProRatedAmt / 100, "0.00")
-                                    .NpaNature = EnumProvisionType.ProvisionOnSecured
+                                    .NpaNature = EnumClass.EnumProvisionType.ProvisionOnSecured
                                     .NetAmount = .Provision
                                     .OperatorID = pOpr
                                     .Status = 1
@@ -2033,7 +2033,7 @@ AA:
                                     .BaseAmount = dblUnSecuredAmount
                                     .ProvisionRate = dblProvRate3
                                     .Provision = Format(dblUnSecuredAmount * dblProvRate3 / 100, "0.00")
-                                    .NpaNature = EnumProvisionType.ProvisionOnUnsecured
+                                    .NpaNature = EnumClass.EnumProvisionType.ProvisionOnUnsecured
                                     .NetAmount = .Provision
                                     .OperatorID = pOpr
                                     .Status = 1
@@ -2069,7 +2069,7 @@ AA:
                                     .BaseAmount = dblClearBal
                                     .ProvisionRate = dblNPAProRatedAmt
                                     .Provision = (dblProvOnSecuredPrin)
-                                    .NpaNature = EnumProvisionType.ProvisionOnSecured
+                                    .NpaNature = EnumClass.EnumProvisionType.ProvisionOnSecured
                                     .NetAmount = .Provision
                                     .OperatorID = pOpr
                                     .Status = 2

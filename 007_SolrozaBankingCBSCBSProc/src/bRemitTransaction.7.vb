@@ -301,13 +301,13 @@ Partial Public Class bRemitTransaction : Inherits BusinessCommon
                 Select Case iVchTp
                     ' ServiceChargesRemDuplicate matches this case but no branch below sets an
                     ' account for it, so it reaches the zero check with lngGLPayableAc = 0.
-                    Case ServiceChargesRemCancel, ServiceChargesRemDuplicate, ServiceChargesRemRevalidat, ServiceChargesRemIncomeVoucher
+                    Case EnumClass.VoucherTypesEnum.ServiceChargesRemCancel, EnumClass.VoucherTypesEnum.ServiceChargesRemDuplicate, EnumClass.VoucherTypesEnum.ServiceChargesRemRevalidat, EnumClass.VoucherTypesEnum.ServiceChargesRemIncomeVoucher
 
-                        If iVchTp = ServiceChargesRemCancel Then
+                        If iVchTp = EnumClass.VoucherTypesEnum.ServiceChargesRemCancel Then
                             lngGLPayableAc = .GetGlPayableAcno(BranchCode, EnumClass.RemittanceParam.GLPayableForCancel, dblAcNo)
-                        ElseIf iVchTp = ServiceChargesRemRevalidat Then
+                        ElseIf iVchTp = EnumClass.VoucherTypesEnum.ServiceChargesRemRevalidat Then
                             lngGLPayableAc = .GetGlPayableAcno(BranchCode, EnumClass.RemittanceParam.GLPayableForRevalidation, dblAcNo)
-                        ElseIf iVchTp = ServiceChargesRemIncomeVoucher Then
+                        ElseIf iVchTp = EnumClass.VoucherTypesEnum.ServiceChargesRemIncomeVoucher Then
                             lngGLPayableAc = .GetGlPayableAcno(BranchCode, EnumClass.RemittanceParam.GLPayableForCharges, dblAcNo)
                         End If
                 End Select

@@ -379,11 +379,11 @@ Partial Public Class bobc
             ' A longer due date debits DE and credits CI, and a shorter one reverses them. Both
             ' legs always carry the same interest amount.
             If nDiffDays > 0 Then
-                drtype = EnOBCDrCr.DE
-                crtype = EnOBCDrCr.CI
+                drtype = EnumClass.EnOBCDrCr.DE
+                crtype = EnumClass.EnOBCDrCr.CI
             Else
-                drtype = EnOBCDrCr.CI
-                crtype = EnOBCDrCr.DE
+                drtype = EnumClass.EnOBCDrCr.CI
+                crtype = EnumClass.EnOBCDrCr.DE
             End If
 
             '** Particulars for being entered here
@@ -404,11 +404,11 @@ Partial Public Class bobc
                                    OBCparticulars, _
                                    Acno, Number, _
                                    FetchWorkingDate(BranchCode), _
-                                   SpaceEnum.OBC, SpaceEnum.CHN, _
-                                   ChannelEnum.Normal, _
-                                   VouEnum.OBC_VCH_CLEAR, _
+                                   EnumClass.SpaceEnum.OBC, EnumClass.SpaceEnum.CHN, _
+                                   EnumClass.ChannelEnum.Normal, _
+                                   EnumClass.VouEnum.OBC_VCH_CLEAR, _
                                    0, BranchCode, _
-                                   DueDtSupervisor, DueDtOperator, InstrumentType.SystemGenerated, "", 0, FetchWorkingDate(BranchCode), _
+                                   DueDtSupervisor, DueDtOperator, EnumClass.InstrumentType.SystemGenerated, "", 0, FetchWorkingDate(BranchCode), _
                                    True, False, False, True, True, "", 0, Nothing, 0, False)
             End With
 
@@ -419,11 +419,11 @@ Partial Public Class bobc
                 fPostDiffVoucher = .PostDailyTrans(DueDtAuthoNode, intAmt, crtype, _
                                    OBCparticulars, intHol, _
                                    Number, FetchWorkingDate(BranchCode), _
-                                   SpaceEnum.OBC, SpaceEnum.CHN, _
-                                   ChannelEnum.Normal, _
-                                   VouEnum.OBC_VCH_CLEAR, _
+                                   EnumClass.SpaceEnum.OBC, EnumClass.SpaceEnum.CHN, _
+                                   EnumClass.ChannelEnum.Normal, _
+                                   EnumClass.VouEnum.OBC_VCH_CLEAR, _
                                    0, BranchCode, _
-                                   DueDtSupervisor, DueDtOperator, InstrumentType.SystemGenerated, "", 0, FetchWorkingDate(BranchCode), _
+                                   DueDtSupervisor, DueDtOperator, EnumClass.InstrumentType.SystemGenerated, "", 0, FetchWorkingDate(BranchCode), _
                                    True, False, False, True, True, "", 0, Nothing, 0, False)
             End With
 

@@ -80,7 +80,7 @@ Partial Public Class bocc
                   End If
                End If
                'Check for base type
-               If .BaseType = CInt(enumBaseType.BasePOD) Then
+               If .BaseType = CInt(EnumClass.enumBaseType.BasePOD) Then
                   If fAcEntriesOnChqPurchase Then
                      ' One debit to the customer covers all charges, e.g. Commission 50 +
                      ' Postage 10 + adjustmentamt 5 = 65. The separate credits below split it
@@ -266,7 +266,7 @@ Partial Public Class bocc
                                                      .commincomeplac, _
                                                      3, _
                                                      "By OCC Purchase Charges " & CStr(BillCtrlType) & " - " & CStr(Number) & " - " & occdate, _
-                                                     CInt(enumModId.Occ), _
+                                                     CInt(EnumClass.enumModId.Occ), _
                                                      PurchaseChargePattern, _
                                                      PurchaseChargeSubPattern, _
                                                      SysCalcPurchaseCharge, _
@@ -280,12 +280,12 @@ Partial Public Class bocc
 
                   ' AndAlso binds tighter than OrElse. BasePOD alone qualifies. TermDeposit or
                   ' PurchaseOpenDeposit qualify only when GetBankNature matches BankNatureCode.
-                  If .BaseType = CInt(enumBaseType.BasePOD) OrElse (.BaseType = CInt(enumBaseType.BaseTermDeposit) OrElse OperationType = EnumClass.EnOCCOperationType.PurchaseOpenDeposit) AndAlso GetBankNature() = enumBankNatureCode.BankNatureCode Then
+                  If .BaseType = CInt(EnumClass.enumBaseType.BasePOD) OrElse (.BaseType = CInt(EnumClass.enumBaseType.BaseTermDeposit) OrElse OperationType = EnumClass.EnOCCOperationType.PurchaseOpenDeposit) AndAlso GetBankNature() = EnumClass.enumBankNatureCode.BankNatureCode Then
                      'Check for base type
                      If interest > 0 And InterestPrd = EnumClass.OCCOBCIntPrd.interestfromlastdate Then
                         ' Here AndAlso binds only to the PurchaseOpenDeposit test. TermDeposit
                         ' qualifies for the customer interest debit whatever the bank nature.
-                        If .BaseType = CInt(enumBaseType.BaseTermDeposit) OrElse OperationType = EnumClass.EnOCCOperationType.PurchaseOpenDeposit AndAlso GetBankNature() = enumBankNatureCode.BankNatureCode Then
+                        If .BaseType = CInt(EnumClass.enumBaseType.BaseTermDeposit) OrElse OperationType = EnumClass.EnOCCOperationType.PurchaseOpenDeposit AndAlso GetBankNature() = EnumClass.enumBankNatureCode.BankNatureCode Then
                            'By OCC Interest. 7460 - 21967 - 11 - 17.06.2009
                            fAcEntriesOnChqPurchase = bBillsCom.PostDailyTrans(nodenumber, _
                                                            interest, _
@@ -315,7 +315,7 @@ Partial Public Class bocc
 
                         ' The split applies only when the due date (purchasedate plus Days)
                         ' falls on or after the year end, and never to term deposits.
-                        If .BaseType <> CInt(enumBaseType.BaseTermDeposit) AndAlso DateAdd(DateInterval.Day, Days, CDate(purchasedate)) >= bBnkParam.YearEndDate Then
+                        If .BaseType <> CInt(EnumClass.enumBaseType.BaseTermDeposit) AndAlso DateAdd(DateInterval.Day, Days, CDate(purchasedate)) >= bBnkParam.YearEndDate Then
                            '2010.04.29
                            Dim d As Object
                            Dim DaysInaNextYR, DaysIn1stYr As Short
