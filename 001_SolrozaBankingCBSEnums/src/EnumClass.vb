@@ -6976,6 +6976,7 @@ Public Class EnumClass
         TellerClosingCashTfr
         VchType_ContraCash
         pwdCashTrn
+        ServiceChargesRemIncomeVoucher
         TransactionRestrictedForNPAManualBatch
         Cheque
         ClgOutward_Outwd
