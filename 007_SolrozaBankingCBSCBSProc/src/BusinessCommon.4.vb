@@ -66,7 +66,7 @@ Partial Public Class BusinessCommon
             Else
                 ' For the insurance bank nature, only accounts whose InterestIndDr is Credit get
                 ' vouchers.
-                If getBankNature = enuBankNatureDef.Insurance Then
+                If getBankNature = BankNatureEnum.Insurance Then
                     If objAcMast.InterestIndDr <> TransactionNatureEnum.Credit Then
                         Return False
                     End If
@@ -87,7 +87,7 @@ Partial Public Class BusinessCommon
                             ' All vouchers carry the full charge amount. For example, a 500 debit
                             ' posting yields a received credit of 500, a payable credit of 500 and
                             ' a loan debit of 500, and strMsg gains three entries.
-                            If getBankNature = enuBankNatureDef.Insurance Then
+                            If getBankNature = BankNatureEnum.Insurance Then
                                 With objDaily
                                     .AcNo = dblChargesReceivedAcno
                                     If pobjDaily.CrDr = TransactionNatureEnum.Debit Then
@@ -165,15 +165,15 @@ Partial Public Class BusinessCommon
                                 ' Insurance charges under the insurance nature, and accounts whose
                                 ' base type is Other under the bank or co-operative nature, use
                                 ' inter-branch accounting. Everything else is a transfer.
-                                If getBankNature = enuBankNatureDef.Insurance Then
+                                If getBankNature = BankNatureEnum.Insurance Then
                                     '--Insurance Charges recovery at Branch Group Accounting in inter Branch
                                     If objChgDetails.ChargesType = 1 Then
                                         .VoucherType = enuVoucherTypes.InterBranchAccounting
                                     Else
                                         .VoucherType = VoucherTypesEnum.Transfer
                                     End If
-                                ElseIf (getBankNature = enuBankNatureDef.CoOperativeBank _
-                                        Or getBankNature = enuBankNatureDef.Bank) _
+                                ElseIf (getBankNature = BankNatureEnum.CoOperativeBank _
+                                        Or getBankNature = BankNatureEnum.Bank) _
                                           And Me.gBaseType(.AcNo) = enuAccountTypes.Other Then
                                     .VoucherType = enuVoucherTypes.InterBranchAccounting
                                 Else

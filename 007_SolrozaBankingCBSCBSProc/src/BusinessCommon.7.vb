@@ -108,7 +108,7 @@ Partial Public Class BusinessCommon
                 .AuthorisationTime = Now()
                 ' Each leg is inserted as already authorised, with the same time as its entry.
                 .Authorised = 1
-                .DenominationFlag = Condition.NO
+                .DenominationFlag = YesNoEnum.No
                 .TrnProcessType = TransProcessEnum.SavingTraslation
 
                 If Not .Amount = 0 Then
@@ -130,7 +130,7 @@ Partial Public Class BusinessCommon
     ''' branch, scroll, batch and operator are set once and carry into every later leg; only the
     ''' fields each leg reassigns change.
     ''' </summary>
-    Private Sub subGenVoucher(ByVal pObjDaily As Object, ByVal dblGlPayableacno As Double, ByVal dblReceivableGlacno As Double, ByVal dblIntPlAcno As Double, ByVal decVchAmt As Decimal, ByVal bytIntIndtype As Byte, ByVal intOprId As Integer, ByVal bytBaseType As Byte, Optional ByVal bytLoanRepaybyuser As Byte = Condition.NO)
+    Private Sub subGenVoucher(ByVal pObjDaily As Object, ByVal dblGlPayableacno As Double, ByVal dblReceivableGlacno As Double, ByVal dblIntPlAcno As Double, ByVal decVchAmt As Decimal, ByVal bytIntIndtype As Byte, ByVal intOprId As Integer, ByVal bytBaseType As Byte, Optional ByVal bytLoanRepaybyuser As Byte = YesNoEnum.No)
         Dim bytBankNature As BankNatureEnum
         Dim objDaily As bDailyTransactions
         Dim dblAcno As Double
@@ -276,7 +276,7 @@ Partial Public Class BusinessCommon
                 .AuthorisationNode = pObjDaily.EntryNode
                 .EntryNode = pObjDaily.EntryNode
                 .Supervisor = intOprId
-                .SystemGenerated = Condition.YES
+                .SystemGenerated = YesNoEnum.Yes
                 ' IFT banks skip this credit leg on the loan account; the debit party effect below
                 ' is posted for every bank nature.
                 If bytBankNature <> BankNatureEnum.IFT Then
@@ -312,10 +312,10 @@ Partial Public Class BusinessCommon
                     ElseIf bytBaseType = ModuleTypesEnum.BaseLoanPay Then
                         .VoucherType = VoucherTypesEnum.LoanRepayment
                     End If
-                    .SystemGenerated = Condition.YES
+                    .SystemGenerated = YesNoEnum.Yes
                 ElseIf bytIntIndtype = 8 Then
                     .VoucherType = VoucherTypesEnum.LoanPayament
-                    .SystemGenerated = Condition.YES
+                    .SystemGenerated = YesNoEnum.Yes
                 End If
             End With
             sSaveDailyTrn(objDaily)
@@ -351,7 +351,7 @@ Partial Public Class BusinessCommon
                         .VoucherType = VoucherTypesEnum.LoanPayament
                     End If
 
-                    .SystemGenerated = Condition.YES
+                    .SystemGenerated = YesNoEnum.Yes
 
                 End With
                 sSaveDailyTrn(objDaily)
@@ -359,7 +359,7 @@ Partial Public Class BusinessCommon
 
             ' The reversals run for non-IFT banks only when the repayment was not entered by the
             ' user. For IFT banks they run only for type 5.
-            If (bytBankNature <> BankNatureEnum.IFT And bytLoanRepaybyuser = Condition.NO) Or (bytBankNature = BankNatureEnum.IFT And bytIntIndtype = 5) Then
+            If (bytBankNature <> BankNatureEnum.IFT And bytLoanRepaybyuser = YesNoEnum.No) Or (bytBankNature = BankNatureEnum.IFT And bytIntIndtype = 5) Then
                 ' The payable debit is never posted for types 8 to 10. Type 3 posts it only for
                 ' BHARAT, and type 5 is excluded for ABC, IFT and the RCBL short name.
                 If (bytIntIndtype = 1 Or bytIntIndtype = 2 Or bytIntIndtype = 4 Or (bytIntIndtype = 5 And (Not ((bytBankNature = BankNatureEnum.ABC) Or (bytBankNature = BankNatureEnum.IFT) Or (UCase(System.Configuration.ConfigurationManager.AppSettings("BankShortName") & "") = "RCBL")))) Or bytIntIndtype = 6 Or bytIntIndtype = 7 Or (bytIntIndtype = 3 And bytBankNature = BankNatureEnum.BHARAT)) Then
@@ -371,7 +371,7 @@ Partial Public Class BusinessCommon
 
                         .Particulars = pstrParticulars & " Payable Revers For A/c " & dblAcno
                         .VoucherType = VoucherTypesEnum.LoanPayament
-                        .SystemGenerated = Condition.YES
+                        .SystemGenerated = YesNoEnum.Yes
                     End With
                     sSaveDailyTrn(objDaily)
                 End If
@@ -384,7 +384,7 @@ Partial Public Class BusinessCommon
                     .TrnType = 3
                     .Particulars = pstrParticulars & " Receivable Revers For A/c " & dblAcno
                     .VoucherType = VoucherTypesEnum.LoanPayament
-                    .SystemGenerated = Condition.YES
+                    .SystemGenerated = YesNoEnum.Yes
 
                 End With
                 sSaveDailyTrn(objDaily)

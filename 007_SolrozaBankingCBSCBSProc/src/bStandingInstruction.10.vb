@@ -358,7 +358,7 @@ Partial Public Class bStandingInstruction
                             bDailyTrans.InitTrn()
                             bDailyTrans.TransactionCode = 0                 '0 for New Trn
                             bDailyTrans.TrnDate = WorkingDate
-                            bDailyTrans.Authorised = Authorisation.Allow
+                            bDailyTrans.Authorised = AuthorisedEnum.Authorised
                             bDailyTrans.AuthorisationTime = Now()
                             bDailyTrans.AuthorisationNode = NodeID
                             bDailyTrans.EntryNode = NodeID
@@ -482,7 +482,7 @@ Partial Public Class bStandingInstruction
 
                                             FillLoanInfoCommon(bDailyTrans.Accounts.AccountType.GenerateInt7RecPayVch, bDailyTrans.Accounts _
                                                 , bDailyTrans.Amount, WorkingDate, bDailyTrans.Accounts.AccountType.ODIntOnDeposit)
-                                            bDailyTrans.Authorised = Authorisation.Pending
+                                            bDailyTrans.Authorised = AuthorisedEnum.UnAuthorised
                                             bDailyTrans.TrnProcessType = TransProcessEnum.tpfForRepayment
                                             bDailyTrans.InsertUpdateRecord(DataUpdateEnum.Insert)
 
@@ -508,7 +508,7 @@ Partial Public Class bStandingInstruction
                                             Else
                                                 uDailyTrans.LoanRepayWithBreakup = False
                                             End If
-                                            uDailyTrans.PassTrn(bDailyTrans.BranchCode, bDailyTrans.TrnAuto, Authorisation.Allow, False) 'pass all of charges in this connection
+                                            uDailyTrans.PassTrn(bDailyTrans.BranchCode, bDailyTrans.TrnAuto, AuthorisedEnum.Authorised, False) 'pass all of charges in this connection
                                         Else
                                             bDailyTrans.InsertUpdateRecord(DataUpdateEnum.Insert)
                                         End If
@@ -694,7 +694,7 @@ Partial Public Class bStandingInstruction
                                     bDailyTrans.LedgerNumber = bDailyTrans.Accounts.Ledger
                                     bDailyTrans.CrDr = TransactionNatureEnum.tnfCredit
                                     bDailyTrans.Particulars = "SI No.: " & rowSI("Code") & " SI Charges"
-                                    bDailyTrans.Authorised = Authorisation.Allow
+                                    bDailyTrans.Authorised = AuthorisedEnum.Authorised
                                     bDailyTrans.AuthorisationTime = Now()
                                     bDailyTrans.AuthorisationNode = NodeID
                                     bDailyTrans.EntryNode = NodeID
@@ -726,7 +726,7 @@ Partial Public Class bStandingInstruction
                                     bDailyTrans.LedgerNumber = bDailyTrans.Accounts.Ledger
                                     bDailyTrans.CrDr = TransactionNatureEnum.tnfDebit
                                     bDailyTrans.Particulars = "SI No.: " & rowSI("Code") & " SI Charges"
-                                    bDailyTrans.Authorised = Authorisation.Allow
+                                    bDailyTrans.Authorised = AuthorisedEnum.Authorised
                                     bDailyTrans.AuthorisationTime = Now()
                                     bDailyTrans.AuthorisationNode = NodeID
                                     bDailyTrans.EntryNode = NodeID

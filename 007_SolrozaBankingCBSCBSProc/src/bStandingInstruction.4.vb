@@ -115,7 +115,7 @@ Partial Public Class bStandingInstruction : Inherits BusinessCommon
                                         IsValid = False
                                     End If
                                     If SICreditAcc.SchemeNature = "R" Then
-                                        If SICreditAcc.DepositMaster.Status = eDepositStatus.ePrematured Then
+                                        If SICreditAcc.DepositMaster.Status = DepositStatusEnum.PreMatured Then
                                             IsValid = False
                                             ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0182") & "|"
                                             ' "SI Credit Account number of the selected deposit account has been premature."

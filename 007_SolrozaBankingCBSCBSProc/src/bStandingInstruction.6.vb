@@ -363,14 +363,14 @@ Partial Public Class bStandingInstruction
                             objDailyTransactions.FundsTrf = 0
                             objDailyTransactions.TransactionCode = 0
                             objDailyTransactions.TrnDate = ThisDate
-                            objDailyTransactions.Authorised = EnumAuthorised.Authorised
+                            objDailyTransactions.Authorised = AuthorisedEnum.Authorised
                             objDailyTransactions.AuthorisationTime = Now
                             objDailyTransactions.AuthorisationNode = NodeID
                             objDailyTransactions.EntryNode = NodeID
                             objDailyTransactions.OperatorID = UserId
                             objDailyTransactions.Supervisor = UserId
                             objDailyTransactions.TrnType = EnumTransactionType.Withdrawal
-                            objDailyTransactions.SystemGenerated = EnumSystemGenerated.System
+                            objDailyTransactions.SystemGenerated = SystemGeneratedEnum.System
 
                             objDailyTransactions.VoucherTakenFrom = EnumClass.ModuleTypesEnum.SI
 
@@ -391,7 +391,7 @@ Partial Public Class bStandingInstruction
                                 ' The deposit number is 1 for a deposit debit and 0 otherwise, as
                                 ' set in cnt above.
                                 objDailyTransactions.DepositNumber = cnt
-                                objDailyTransactions.AcType = gAcType(oRow("DebitAcno"))
+                                objDailyTransactions.AcType = gAccountType(oRow("DebitAcno"))
                                 objDailyTransactions.LedgerNumber = objDailyTransactions.Accounts.Ledger
                                 objDailyTransactions.CrDr = EnumClass.TransactionNatureEnum.SIDebit
                                 objDailyTransactions.Particulars = "SI No : " & oRow("Code") & " " & oRow("DebitParticulars")
@@ -418,7 +418,7 @@ Partial Public Class bStandingInstruction
                                             objDailyTransactions.Amount = sngSiAmount
                                             objDailyTransactions.AcNo = CDbl(oRow("CreditAcno"))
                                             objDailyTransactions.BranchCode = oRow("BranchCode")
-                                            objDailyTransactions.AcType = gAcType(oRow("CreditAcno"))
+                                            objDailyTransactions.AcType = gAccountType(oRow("CreditAcno"))
                                             objDailyTransactions.DepositNumber = oRow("DepositNumber")
                                             objDailyTransactions.LedgerNumber = objDailyTransactions.Accounts.Ledger
                                             objDailyTransactions.CrDr = EnumClass.TransactionNatureEnum.SICredit
@@ -496,7 +496,7 @@ Partial Public Class bStandingInstruction
                                                 ' through uDailyTransactions.PassTrn with the loan
                                                 ' break-up. The vs*3 values are read only after
                                                 ' FillLoanInfoCommon has run.
-                                                objDailyTransactions.Authorised = EnumAuthorised.PendingAuthorisation
+                                                objDailyTransactions.Authorised = AuthorisedEnum.UnAuthorised
                                                 objDailyTransactions.TrnProcessType = EnumClass.TransProcessEnum.Others
                                                 objDailyTransactions.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                                 If objTrn Is Nothing Then objTrn = New uDailyTransactions
@@ -556,7 +556,7 @@ Partial Public Class bStandingInstruction
                                             objDailyTransactions.Amount = sngSiAmount
                                             objDailyTransactions.AcNo = CDbl(oRow("CreditAcno"))
                                             objDailyTransactions.BranchCode = oRow("BranchCode")
-                                            objDailyTransactions.AcType = gAcType(oRow("CreditAcno"))
+                                            objDailyTransactions.AcType = gAccountType(oRow("CreditAcno"))
                                             objDailyTransactions.DepositNumber = 0
                                             objDailyTransactions.LedgerNumber = objDailyTransactions.Accounts.Ledger
                                             objDailyTransactions.CrDr = EnumClass.TransactionNatureEnum.SICredit
@@ -662,7 +662,7 @@ Partial Public Class bStandingInstruction
                                                 objDailyTransactions.AcNo = objRemParam.CommissionPLAC
                                                 objDailyTransactions.BranchCode = oRow("BranchCode")
                                                 objDailyTransactions.LedgerNumber = objDailyTransactions.Accounts.Ledger
-                                                objDailyTransactions.AcType = gAcType(objRemParam.CommissionPLAC)
+                                                objDailyTransactions.AcType = gAccountType(objRemParam.CommissionPLAC)
                                                 objDailyTransactions.ServiceTaxVoucherInfo = objDailyTransactions.RemitDetails.CalcServiceTaxVoucherInfo
                                                 objDailyTransactions.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
 
@@ -690,7 +690,7 @@ Partial Public Class bStandingInstruction
                                                 objDailyTransactions.AcNo = objRemParam.ExchangePLAC
                                                 objDailyTransactions.BranchCode = oRow("BranchCode")
                                                 objDailyTransactions.LedgerNumber = objDailyTransactions.Accounts.Ledger
-                                                objDailyTransactions.AcType = gAcType(objRemParam.ExchangePLAC)
+                                                objDailyTransactions.AcType = gAccountType(objRemParam.ExchangePLAC)
                                                 objDailyTransactions.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
 
                                                 AddRecToIncomeLekage(EnumServicePremType.Exchange, objDailyTransactions.BranchCode, objDailyTransactions.TrnDate, objDailyTransactions.TrnAuto, oRow("DebitAcno"), objDailyTransactions.AcNo, objDailyTransactions.CrDr, objDailyTransactions.Particulars, EnumCharges.ChargesEnum.DDDDExchRecAgainst, oRow("DDExchPattern").ToString, oRow("DDExchSubPattern").ToString, IIf(IsDBNull(oRow("SysCalcExchange")), 0, oRow("SysCalcExchange")), objDailyTransactions.Amount, Amount, 0)
@@ -708,7 +708,7 @@ Partial Public Class bStandingInstruction
                                             objDailyTransactions.Amount = sngSiAmount - objDailyTransactions.RemitDetails.Commission - objDailyTransactions.RemitDetails.Exchange
                                             objDailyTransactions.AcNo = CDbl(oRow("CreditAcno"))
                                             objDailyTransactions.BranchCode = oRow("BranchCode")
-                                            objDailyTransactions.AcType = gAcType(oRow("CreditAcno"))
+                                            objDailyTransactions.AcType = gAccountType(oRow("CreditAcno"))
                                             objDailyTransactions.LedgerNumber = objDailyTransactions.Accounts.Ledger
                                             Select Case oRow("CreditTO")
                                                 Case EnumDebitTo.MTTT
@@ -739,20 +739,20 @@ Partial Public Class bStandingInstruction
                                         objDailyTransactions.AcNo = oRow("DebitAcno")
                                         objDailyTransactions.BranchCode = oRow("BranchCode")
                                         objDailyTransactions.TrnType = EnumTransactionType.Withdrawal
-                                        objDailyTransactions.AcType = gAcType(oRow("DebitAcno"))
+                                        objDailyTransactions.AcType = gAccountType(oRow("DebitAcno"))
                                         objDailyTransactions.LedgerNumber = objDailyTransactions.Accounts.Ledger
                                         objDailyTransactions.CrDr = EnumClass.TransactionNatureEnum.SIDebit
                                         objDailyTransactions.Particulars = "SI No.: " & oRow("Code") & " SI Charges"
                                         ' The authorisation and process fields are set again
                                         ' because the loan path above may have left them as
                                         ' PendingAuthorisation and Others.
-                                        objDailyTransactions.Authorised = EnumAuthorised.Authorised
+                                        objDailyTransactions.Authorised = AuthorisedEnum.Authorised
                                         objDailyTransactions.AuthorisationTime = Now
                                         objDailyTransactions.AuthorisationNode = NodeID
                                         objDailyTransactions.EntryNode = NodeID
                                         objDailyTransactions.OperatorID = UserId
                                         objDailyTransactions.Supervisor = UserId
-                                        objDailyTransactions.SystemGenerated = EnumSystemGenerated.System
+                                        objDailyTransactions.SystemGenerated = SystemGeneratedEnum.System
                                         objDailyTransactions.TrnProcessType = EnumClass.TransProcessEnum.SI
 
                                         ' strSchNature was captured when the debit account was
@@ -776,18 +776,18 @@ Partial Public Class bStandingInstruction
                                         objDailyTransactions.Amount = oRow("SIcharges")
                                         objDailyTransactions.AcNo = intBMAcntNo
                                         objDailyTransactions.BranchCode = oRow("BranchCode")
-                                        objDailyTransactions.AcType = gAcType(intBMAcntNo)
+                                        objDailyTransactions.AcType = gAccountType(intBMAcntNo)
                                         objDailyTransactions.TrnType = EnumTransactionType.Withdrawal
                                         objDailyTransactions.LedgerNumber = objDailyTransactions.Accounts.Ledger
                                         objDailyTransactions.CrDr = EnumClass.TransactionNatureEnum.SICredit
                                         objDailyTransactions.Particulars = "SI No.: " & oRow("Code") & " SI Charges"
-                                        objDailyTransactions.Authorised = EnumAuthorised.Authorised
+                                        objDailyTransactions.Authorised = AuthorisedEnum.Authorised
                                         objDailyTransactions.AuthorisationTime = Now
                                         objDailyTransactions.AuthorisationNode = NodeID
                                         objDailyTransactions.EntryNode = NodeID
                                         objDailyTransactions.OperatorID = UserId
                                         objDailyTransactions.Supervisor = UserId
-                                        objDailyTransactions.SystemGenerated = EnumSystemGenerated.System
+                                        objDailyTransactions.SystemGenerated = SystemGeneratedEnum.System
                                         objDailyTransactions.TrnProcessType = EnumClass.TransProcessEnum.SI
                                         objDailyTransactions.VoucherType = EnumClass.VoucherTypesEnum.PAYMENT
                                         objDailyTransactions.ServiceTaxVoucherInfo = oRow("STSIChargesVoucherInfo") & ""
@@ -862,7 +862,7 @@ EndLoop:
                             objDailyTransactions.Amount = oRow("UnExecutionChg")
                             objDailyTransactions.AcNo = oRow("DebitAcno")
                             objDailyTransactions.BranchCode = oRow("BranchCode")
-                            objDailyTransactions.AcType = gAcType(oRow("DebitAcno"))
+                            objDailyTransactions.AcType = gAccountType(oRow("DebitAcno"))
                             objDailyTransactions.TrnType = EnumTransactionType.Withdrawal
                             objDailyTransactions.LedgerNumber = objDailyTransactions.Accounts.Ledger
                             objDailyTransactions.CrDr = EnumClass.TransactionNatureEnum.SIDebit
@@ -875,7 +875,7 @@ EndLoop:
                             objDailyTransactions.AcNo = intBMAcntNoExec
                             objDailyTransactions.BranchCode = oRow("BranchCode")
                             objDailyTransactions.TrnType = EnumTransactionType.Withdrawal
-                            objDailyTransactions.AcType = gAcType(intBMAcntNoExec)
+                            objDailyTransactions.AcType = gAccountType(intBMAcntNoExec)
                             objDailyTransactions.LedgerNumber = objDailyTransactions.Accounts.Ledger
                             objDailyTransactions.CrDr = EnumClass.TransactionNatureEnum.SICredit
                             objDailyTransactions.Particulars = "SI No.: " & oRow("Code") & " SI Unexecution Charges"

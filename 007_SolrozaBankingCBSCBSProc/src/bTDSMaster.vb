@@ -1504,7 +1504,7 @@ ProcExit:
 
             With DailyTrans
                 .AcNo = pAcnoDep(0)
-                .AcType = gACType(.AcNo)
+                .AcType = gAccountType(.AcNo)
                 objAcTypes.GetRecord(.AcType, gAcCurrency(.AcNo))
                 .Amount = Me.TDSAmount
                 If pIsPayByBCPO Then

@@ -936,7 +936,7 @@ Public Class bTrnNormalAscii
 
             ' A type counts as a borrower type when BorrowerAcType is non-zero or IsBorrowerType
             ' is 1. The debit side is looked up by the account's type and currency.
-            If objAcType.GetRecord(gAcType(pDrAcNo), gAcCurrency(pDrAcNo)) Then
+            If objAcType.GetRecord(gAccountType(pDrAcNo), gAcCurrency(pDrAcNo)) Then
                 If objAcType.BorrowerAcType <> 0 Or objAcType.IsBorrowerType = 1 Then
                     blnISBorrowDebThisType = True
                     mintReplInsta = IIf(objAcType.TotalRenewalPeriodNotMoreThan = 1, True, False)

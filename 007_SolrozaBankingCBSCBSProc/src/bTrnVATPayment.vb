@@ -449,7 +449,7 @@ Public Class bTrnVatPayment
             With DailyTrans
                 ' The account number is taken from the first column of the first row returned.
                 .AcNo = lgDt.Rows(0)(0)
-                .AcType = Me.gAcType(.AcNo)
+                .AcType = Me.gAccountType(.AcNo)
                 lgAcType.GetRecord(.AcType, Me.gAcCurrency(.AcNo))
 
                 .Amount = DailyTrans.Amount

@@ -38,8 +38,8 @@ Partial Public Class bUsers
 
                 Dim gFunc As New General.oldFunctions
 
-                strOldPass = gFunc.Encrypt3Des(Trim(pOldPassWord), General.oldFunctions.eSoftware.User)
-                strNewPass = gFunc.Encrypt3Des(Trim(pNewPassword), General.oldFunctions.eSoftware.User)
+                strOldPass = gFunc.Encrypt3Des(Trim(pOldPassWord), General.clsFunctions.eSoftware.User)
+                strNewPass = gFunc.Encrypt3Des(Trim(pNewPassword), General.clsFunctions.eSoftware.User)
 
                 gFunc = Nothing
 

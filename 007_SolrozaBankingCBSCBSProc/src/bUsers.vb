@@ -913,7 +913,7 @@ Partial Public Class bUsers
                 CBSPassword = gFunc.EncryptUserPassword(Trim(strPassword), Me.AlphaCode.ToUpper(), clsFunctions.eSoftware.BankingMain)
             ElseIf CBSPasswordCheck = CBSPasswordTypeEnum.cbs_vb Then
                 Dim gFunc1 As New oldFunctions
-                CBSPassword = gFunc1.Encrypt3Des(Trim(strPassword), oldFunctions.eSoftware.BankingMain)
+                CBSPassword = gFunc1.Encrypt3Des(Trim(strPassword), clsFunctions.eSoftware.BankingMain)
                 gFunc1 = Nothing
             End If
             If Me.Disabled Then

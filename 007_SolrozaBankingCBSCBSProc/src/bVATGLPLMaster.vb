@@ -405,7 +405,7 @@ ExitLine:
             mWorkingDate = gWorkingDateOfHO()
             PassReject = False
             If Me.GetRecord(pGLPLAcNo) Then
-                Me.IsAuthorised = TransactionAuthorise.Authorised
+                Me.IsAuthorised = TransactionAuthoriseEnum.Authorised
                 Me.Supervisor = pnSpr
                 Me.AuthoriseNode = pNodeId
                 If pntPassReject = TransactionPassRejectEnum.Pass Then
@@ -448,7 +448,7 @@ ExitProc:
             objAccount = New bAccounts
             objtds = New dVATGLPLMaster()
             If objAccount.GetRecord(GlPlAcNo, Nothing, 0, 0, True, True) Then
-                If objAccount.BaseType = AccountBaseType.GLPL Then
+                If objAccount.BaseType = BaseTypeEnum.GLPL Then
                     'VALID GLHEADACNO
                     If objAccount.IsValidAccount Then
                     Else
@@ -464,7 +464,7 @@ ExitProc:
                 IsValid = False
             End If
             If objAccount.GetRecord(AcNoForCredit, Nothing, 0, 0, True, True) Then
-                If objAccount.BaseType = AccountBaseType.GLPL Then
+                If objAccount.BaseType = BaseTypeEnum.GLPL Then
                     'VALID GLHEADACNO
                     If objAccount.IsValidAccount Then
                     Else

@@ -312,7 +312,7 @@ Partial Public Class uCleringTransactions
                     .AllowPrinting = 0
                     .ChkDebit = 1
                     Dim drLoan As DataRow
-                    drLoan = .sSetdataRowForLoanInt(dtWorkingDate, gBranchCode(dblAcno), gBranchCode(dblAcno), GetDoubleValue(dblAcno), GetDoubleValue(dblAcno), gActype(dblAcno), gActype(dblAcno), False, False, 1, False)
+                    drLoan = .sSetdataRowForLoanInt(dtWorkingDate, gBranchCode(dblAcno), gBranchCode(dblAcno), GetDoubleValue(dblAcno), GetDoubleValue(dblAcno), gAccountType(dblAcno), gAccountType(dblAcno), False, False, 1, False)
                     .drLoan = drLoan
                     .fFindLoanInt(dblAcno, False)
                     decDebitInterest = .NetDrIntCalculated
@@ -335,7 +335,7 @@ Partial Public Class uCleringTransactions
                     .AllowPrinting = 0
                     .ChkDebit = 1
                     Dim drLoan As DataRow
-                    drLoan = .sSetdataRowForAdvInt(dtWorkingDate, gBranchCode(dblAcno), gBranchCode(dblAcno), GetDoubleValue(dblAcno), GetDoubleValue(dblAcno), gActype(dblAcno), gActype(dblAcno), False, False, 2)
+                    drLoan = .sSetdataRowForAdvInt(dtWorkingDate, gBranchCode(dblAcno), gBranchCode(dblAcno), GetDoubleValue(dblAcno), GetDoubleValue(dblAcno), gAccountType(dblAcno), gAccountType(dblAcno), False, False, 2)
                     .drLoan = drLoan
                     .fFindLoanInt(dblAcno, False)
                     decDebitInterest = .NetDrIntCalculated
@@ -361,7 +361,7 @@ Partial Public Class uCleringTransactions
                 .mVarWorkingDate = dtWorkingDate
                 .mvarBasetype = bytBaseType
                 .dblTDBatchNumber = TDBatchNumber
-                .fBrAcTypeWise(gActype(dblAcno), gActype(dblAcno), "", False, Date.MinValue, Date.MinValue)
+                .fBrAcTypeWise(gAccountType(dblAcno), gAccountType(dblAcno), "", False, Date.MinValue, Date.MinValue)
             End With
         Catch ex As Exception
             Throw LANVOVEXError(ex, "ApplyDebitInterestTillDate", g_modName)

@@ -453,7 +453,7 @@ Partial Public Class uCleringTransactions
             ' A party effect leg is posted for APEX banks or when the receivable party is debited.
             ' Its nature starts as receivable credit and is swapped below for a receivable party
             ' debit.
-            If bnatBankNature = enmBankNature.IsAPEX Or blnIsReceivablePartyDebit = True Then
+            If bnatBankNature = BankNatureEnum.ApexBank Or blnIsReceivablePartyDebit = True Then
                 With objTransaction
                     .AcNo = pObjDaily("AcNo")
                     .CrDr = TransactionNatureEnum.AccountReceivableCredit
@@ -516,7 +516,7 @@ Partial Public Class uCleringTransactions
                             ' restored from the source row.
                             .CrDr += 2
                         End If
-                    ElseIf bnatBankNature = enmBankNature.IsAPEX Then
+                    ElseIf bnatBankNature = BankNatureEnum.ApexBank Then
 
                         If pObjDaily("crdr") = TransactionNatureEnum.External Or pObjDaily("crdr") = TransactionNatureEnum.AccountReceivableCredit Then
                             .CrDr = pObjDaily("crdr") + 2
@@ -567,7 +567,7 @@ Partial Public Class uCleringTransactions
                     ' posting.
                     .AcNo = dblIntPlAcno
 
-                    If blnCashCrossCurrency = True Or bnatBankNature = enmBankNature.IsAPEX Then
+                    If blnCashCrossCurrency = True Or bnatBankNature = BankNatureEnum.ApexBank Then
                         If pObjDaily("crdr") = TransactionNatureEnum.External Or pObjDaily("crdr") = TransactionNatureEnum.AccountReceivableCredit Then
                             ' The offset applies only to External or AccountReceivableCredit
                             ' natures. Any other nature keeps the source value restored earlier.

@@ -34,15 +34,15 @@ Partial Public Class uCleringTransactions
                     If dRow.Item("clgtype") > 0 Then
 
                         Select Case Val(dRow.Item("clgtype"))
-                            Case iCBSPrimeUtilities.basEnum.ClearingTypes.Normal
+                            Case EnumClearingTypes.Normal
                                 StrGetUnAuthorisedListForDayEnd &= "Normal Clearing^"
-                            Case iCBSPrimeUtilities.basEnum.ClearingTypes.Second
+                            Case EnumClearingTypes.Second
                                 StrGetUnAuthorisedListForDayEnd &= "Clearing Type-2^"
-                            Case iCBSPrimeUtilities.basEnum.ClearingTypes.HighValue
+                            Case EnumClearingTypes.HighValue
                                 StrGetUnAuthorisedListForDayEnd &= "HighValue^"
-                            Case iCBSPrimeUtilities.basEnum.ClearingTypes.Instrument
+                            Case EnumClearingTypes.Instrument
                                 StrGetUnAuthorisedListForDayEnd &= "Instrument^"
-                            Case iCBSPrimeUtilities.basEnum.ClearingTypes.Special
+                            Case EnumClearingTypes.Special
                                 StrGetUnAuthorisedListForDayEnd &= "Special^"
                         End Select
                     End If
@@ -129,7 +129,7 @@ Partial Public Class uCleringTransactions
             End If
 
             ' A voucher that is already authorised cannot be passed again.
-            If mvarAuthorised = basEnum.AuthoriseCode.Authorised Then
+            If mvarAuthorised = AuthorisedEnum.Authorised Then
                 PassTrn = False
                 ErrorStr = GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0260") & "|"
                 GoTo ErrorLine
@@ -204,7 +204,7 @@ Partial Public Class uCleringTransactions
             mvarAuthorisationNode = lngSLastNode
 
             mvarAuthorisationTime = Now
-            mvarAuthorised = basEnum.AuthoriseCode.Authorised
+            mvarAuthorised = AuthorisedEnum.Authorised
 
             ' Taken together, this check and the next one run setLoanRecValues for every Paid_Loan
             ' voucher, with or without vGlobalAutho.
@@ -291,7 +291,7 @@ ErrorLine:
             End If
 
             ' An authorised voucher cannot be rejected.
-            If mvarAuthorised = basEnum.AuthoriseCode.Authorised Then
+            If mvarAuthorised = AuthorisedEnum.Authorised Then
                 RejectTrn = False
                 ErrorStr = GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0260")
                 GoTo ErrorLine
@@ -309,7 +309,7 @@ ErrorLine:
             Me.AuthorisationTime = Now
             ' A rejected voucher is stored as authorised and cleared. PassTrn then refuses it
             ' through its cleared check, and RejectTrn through its authorised check.
-            Me.Authorised = basEnum.AuthoriseCode.Authorised
+            Me.Authorised = AuthorisedEnum.Authorised
             Me.Status = basEnum.TransactionStatus.Cleared
 
             ' drMain points back at the loaded row, so FillRs writes the reject details into the

@@ -215,7 +215,7 @@ Partial Public Class uDailyTransactions
             ' The parent is re-read after the splits and flagged as split. SaveAll runs only if
             ' that update succeeds.
             If IBIT.GetRecord(pBranchCode, pCode, pyear, pNumber, intIBITOrgResp, Nothing) Then
-                IBIT.IsEntrySplit = bEnum.YesNoNumbers.enuYes
+                IBIT.IsEntrySplit = YesNoEnum.Yes
                 If IBIT.InsertUpdateRecord(DataUpdateEnum.Update) Then
                     SaveAll()
                 End If
@@ -408,7 +408,7 @@ Exit_fun:
             If objAccType.GetRecord(intAcType, pCurrencyCode) Then
                 ' Only an explicit enuNo blocks debits. An account type that is not found allows
                 ' them.
-                If objAccType.DrAllowedAfterInsExpired = YesNoAll.enuNo Then
+                If objAccType.DrAllowedAfterInsExpired = YesNoEnum.No Then
                     isDrTrnAllowedAfterInsExp = False
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource,
                                                              "Trn0352") & "|"

@@ -886,7 +886,7 @@ Partial Public Class uDailyTransactions
                             ' This applies only to a coin-passing update of a monthly-income
                             ' GL with a non-zero cheque and a nature above TrTransfer. The
                             ' cheque details are written before the deposit master.
-                            If objAc.GLPL.IsMonthlyIncomeGL = SBAccountType._Yes And mvarCrDr > TransactionNatureEnum.TrTransfer And Not mvarChequeNumber = 0 And UpdateMode = DataUpdateEnum.Update And TrnProcessType = TransProcessEnum.CoinTran And Me(mvarAcNo) = 1 Then
+                            If objAc.GLPL.IsMonthlyIncomeGL = YesNoEnum.Yes And mvarCrDr > TransactionNatureEnum.TrTransfer And Not mvarChequeNumber = 0 And UpdateMode = DataUpdateEnum.Update And TrnProcessType = TransProcessEnum.CoinTran And Me(mvarAcNo) = 1 Then
 
                                 objTrans.updateForwardintChqDetails(CDate(mvarTrnDate), mvarAcNo, mvarChequeNumber, mvarSupervisor)
 

@@ -205,7 +205,7 @@ Partial Public Class uDailyTransactions
                             objCrLine.CreateDate = pTrnDate
                             objCrLine.Startdate = pTrnDate
                             objCrLine.EndDate = DateAdd(DateInterval.Day, TODValidPeriod - 1, pTrnDate)
-                            objCrLine.Authorised = NO
+                            objCrLine.Authorised = YesNoEnum.No
                             objCrLine.OperatorID = pOpr
                             objCrLine.Supervisor = pOpr
                             objCrLine.InsertUpdateRecord(DataUpdateEnum.Insert)
@@ -232,7 +232,7 @@ Partial Public Class uDailyTransactions
                             .DocRenewalDate = .RenewalDate
                             .StockRenewalDate = .RenewalDate
                             .Status = STATUSActive
-                            .Authorised = NO
+                            .Authorised = YesNoEnum.No
                             .MarginPercentage = 0
                             .Operator_Renamed = pOpr
                             .Supervisor = pOpr
@@ -270,7 +270,7 @@ Partial Public Class uDailyTransactions
             If CrDr = TransactionNatureEnum.CashOut Then
                 objBankParam = New bBankParameters
                 objBankParam.GetRecord()
-                If TrnProcessType = TransProcessEnum.Vouchers And mvarAuthorised = YES And (UpdateMode = DataUpdateEnum.Insert Or UpdateMode = DataUpdateEnum.Update) Then
+                If TrnProcessType = TransProcessEnum.Vouchers And mvarAuthorised = YesNoEnum.Yes And (UpdateMode = DataUpdateEnum.Insert Or UpdateMode = DataUpdateEnum.Update) Then
                     If objBankParam.BankNature <> BankNatureEnum.Mutual Then
                         CheckAndGenerateTODEntry(True, mvarAuto, mvarBranchCode, mvarTrnDate, mvarAcNo, TransactionNatureEnum.CashOut, mvarAmount, IIf(mvarSupervisor = 0, mvarOperator, mvarSupervisor), mvarEntryNode, ErrMsg)
                     End If
@@ -289,7 +289,7 @@ Partial Public Class uDailyTransactions
                     End If
                 End If
                 If objBankParam.BankNature = BankNatureEnum.Regular Then
-                    If TrnProcessType = TransProcessEnum.Vouchers And mvarAuthorised = YES Then
+                    If TrnProcessType = TransProcessEnum.Vouchers And mvarAuthorised = YesNoEnum.Yes Then
                         objDailyTrans = New dDailytransactions
                         objDailyTrans.UpdateWeeklyDrTurnOver(mvarAcNo, mvarAmount)
                         objDailyTrans = Nothing
@@ -351,7 +351,7 @@ Partial Public Class uDailyTransactions
                         End If
                     End With
                 End If
-                If TrnProcessType = TransProcessEnum.Vouchers And mvarAuthorised = YES And (UpdateMode = DataUpdateEnum.Insert Or UpdateMode = DataUpdateEnum.Update) Then
+                If TrnProcessType = TransProcessEnum.Vouchers And mvarAuthorised = YesNoEnum.Yes And (UpdateMode = DataUpdateEnum.Insert Or UpdateMode = DataUpdateEnum.Update) Then
                     CheckAndGenerateTODEntry(True, mvarAuto, mvarBranchCode, mvarTrnDate, mvarAcNo, TransactionNatureEnum.ClearingOut, mvarAmount, IIf(mvarSupervisor = 0, mvarOperator, mvarSupervisor), mvarEntryNode, ErrMsg)
                 End If
                 If TrnProcessType = TransProcessEnum.Vouchers Or PostOffLine Then
