@@ -274,6 +274,9 @@ Public Class EnumClass
         GLCash
         GL
         PL
+        eDeposits
+        eLocker
+        ACCOUNT_TYPE_CASHCREDIT
     End Enum
 
     Public Enum AccountTypesEnum
@@ -1086,6 +1089,7 @@ Public Class EnumClass
         IslamicBank
         TortezaCentralCoOpBank
         JuspayPayGate
+        Insurance
     End Enum
 
     Public Enum BankNatureLDB
@@ -1278,6 +1282,9 @@ Public Class EnumClass
         HighNetworthIndCC
         S_GODOWN
         INVENTORY
+        btGlobal
+        btOperative
+        btTermDeposit
     End Enum
 
     Public Enum BCPOStatusEnum
@@ -2711,6 +2718,7 @@ Public Class EnumClass
 
     Public Enum EnumBaseAcTypes
         CashCredit
+        actypeCurGLSubHead
     End Enum
 
     Public Enum enumChargeReason
@@ -5438,6 +5446,9 @@ Public Class EnumClass
         Reversed
         Varified
         Delete
+        Pass
+        Rejected
+        Cleared
     End Enum
 
     Public Enum TransactionsTypeEnum
@@ -5915,6 +5926,8 @@ Public Class EnumClass
         effect
         Cleared
         Cash
+        PurchaseOfDemandDraft
+        TransferWithdraw
     End Enum
 
     Public Enum TransTypesEnum
@@ -6004,6 +6017,11 @@ Public Class EnumClass
 
     Public Enum TrnTypesEnum
         CashPayment
+        Charges
+        LoanCharges
+        LoanInsuranceChg
+        Transfer
+        NewLoanLedgerfees
     End Enum
 
     Public Enum TrueFalseEnum
@@ -6913,6 +6931,8 @@ Public Class EnumClass
         Cheque
         ClgOutward_Outwd
         iVT_ReleaseVoucher
+        InterBranchAccounting
+        Paid_Loan
     End Enum
 
     Public Enum WanConnectionEnum
@@ -6929,6 +6949,148 @@ Public Class EnumClass
     Public Enum YesNoEnum
         No = 0
         Yes = 1
+    End Enum
+
+    ' Enums that 007 callers (files bs..bz, u and the rest, issue 15) use and no file held.
+    ' EnumDebitTo: the CreditTO codes of a standing instruction (siExecuteARS tests the same codes as numbers).
+    Public Enum EnumDebitTo
+        Account = 1
+        MTTT = 2
+        DemandDraft = 3
+        PayOrder = 4
+        RTGS = 5
+        HeadOffice = 6
+        IIFTSB
+    End Enum
+
+    ' FixedVariable of a standing instruction: 1 is a fixed amount (bStandingInstruction.IsValid).
+    Public Enum eSIAmountInstructions
+        eAmount = 1
+        eBalanceMinimum
+    End Enum
+
+    ' CreditTO of a standing instruction: 2 holds for clearance (locker), 3 pays a third party.
+    Public Enum eSIAutoCreditDebit
+        eLiabilitySuspense = 2
+        eOtherAccountPayment = 3
+    End Enum
+
+    Public Enum AccountModuleCodeEnum
+        Clearing
+    End Enum
+
+    Public Class BankConstantEnum
+        Public Enum SBAnkConstants
+            bnkSellanix
+            bnkFields
+            bnkZenvifen
+            bnkTelvobex
+            bnkHealth
+        End Enum
+    End Class
+
+    Public Class BusinessEnums
+        Public Enum RecordStatus
+            Rejected
+        End Enum
+    End Class
+
+    Public Enum CustomerOpStatus
+        CUSTSTATUSOPERATIVE
+    End Enum
+
+    Public Enum EnumICC
+        RemitChq
+    End Enum
+
+    Public Enum EnumLienStatus
+        LIEN_MARK
+    End Enum
+
+    Public Enum EnumOnOff
+        [On]
+    End Enum
+
+    Public Enum EnumServicePremType
+        CalculatedComm
+        Exchange
+    End Enum
+
+    Public Class GeneralEnum
+        Public Enum OperationalOrNot
+            Death
+        End Enum
+        Public Enum SuspendedOrNot
+            Death
+        End Enum
+    End Class
+
+    Public Enum IsVarTrue
+        IsVarFalse
+    End Enum
+
+    Public Enum LimitLoanBase
+        LimitCrLine
+    End Enum
+
+    Public Enum LimitSecurity
+        UnSecurity
+    End Enum
+
+    Public Enum LoanAppSanctionStatus
+        ApplSanctioned
+        ApplInactive
+    End Enum
+
+    Public Enum LoanDetailsRecType
+        ValueOf_ShadowLoan
+    End Enum
+
+    Public Enum PL_Level
+        None
+    End Enum
+
+    Public Enum RemitTransType
+        Payment
+    End Enum
+
+    Public Enum TDIntRepatMat
+        heExternal
+    End Enum
+
+    Public Enum TimerMasterStatus
+        SetThirdTimer
+    End Enum
+
+    Public Enum TrnParticular
+        RDVoucher
+        RDContraVoucher
+    End Enum
+
+    Public Enum TrnUtilityTypes
+        None
+    End Enum
+
+    Public Class basEnum
+        ' ReceivedInd 9 marks salary-due rows whose transactions were withdrawn (uCleringTransactions).
+        Public Enum LoanPaymentScheduleFlag
+            ReceivedInd_TransactionsWithdrawn = 9
+        End Enum
+        Public Enum PassingLimitType
+            CashLimit
+        End Enum
+    End Class
+
+    Public Enum eIBTransaction
+        NonIB
+    End Enum
+
+    Public Enum eNodeType
+        eGeneral
+    End Enum
+
+    Public Enum enumTransationModuleType
+        OpenFD
     End Enum
 
 End Class

@@ -95,7 +95,7 @@ Partial Public Class BusinessCommon
                                     Else
                                         .CrDr = TransactionNatureEnum.Debit
                                     End If
-                                    .TrnType = enuTrnTypes.Charges
+                                    .TrnType = TrnTypesEnum.Charges
                                     .Amount = decAmount
                                     If objChgDetails.ChargesType = 1 Then
                                         .Particulars = "Insurance Charges"
@@ -157,9 +157,9 @@ Partial Public Class BusinessCommon
                                 .AcNo = pobjDaily.AcNo
                                 .CrDr = pobjDaily.CrDr
                                 If objChgDetails.ChargesType = 1 Then
-                                    .TrnType = enuTrnTypes.LoanInsuranceChg
+                                    .TrnType = TrnTypesEnum.LoanInsuranceChg
                                 Else
-                                    .TrnType = enuTrnTypes.LoanCharges
+                                    .TrnType = TrnTypesEnum.LoanCharges
                                 End If
                                 .Amount = decAmount
                                 ' Insurance charges under the insurance nature, and accounts whose
@@ -168,14 +168,14 @@ Partial Public Class BusinessCommon
                                 If getBankNature = BankNatureEnum.Insurance Then
                                     '--Insurance Charges recovery at Branch Group Accounting in inter Branch
                                     If objChgDetails.ChargesType = 1 Then
-                                        .VoucherType = enuVoucherTypes.InterBranchAccounting
+                                        .VoucherType = VoucherTypesEnum.InterBranchAccounting
                                     Else
                                         .VoucherType = VoucherTypesEnum.Transfer
                                     End If
                                 ElseIf (getBankNature = BankNatureEnum.CoOperativeBank _
                                         Or getBankNature = BankNatureEnum.Bank) _
-                                          And Me.gBaseType(.AcNo) = enuAccountTypes.Other Then
-                                    .VoucherType = enuVoucherTypes.InterBranchAccounting
+                                          And Me.gBaseType(.AcNo) = BaseTypeEnum.Others Then
+                                    .VoucherType = VoucherTypesEnum.InterBranchAccounting
                                 Else
                                     .VoucherType = VoucherTypesEnum.Transfer
                                 End If

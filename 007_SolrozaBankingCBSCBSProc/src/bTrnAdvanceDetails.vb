@@ -437,7 +437,7 @@ Public Class bTrnAdvanceDetails
                 With objTrn
                     .AcType = AcType(objAcMAster.Acno)
                     .CrDr = TransactionNatureEnum.Debit
-                    .TrnType = TrnTypes.Transfer
+                    .TrnType = TrnTypesEnum.Transfer
                     .AcNo = objAcMAster.Acno
                     .BranchCode = objDaily.BranchCode
                     .Particulars = Particulars
@@ -447,7 +447,7 @@ Public Class bTrnAdvanceDetails
                     .InsertUpdateRecord(DataUpdateEnum.Insert)
                 End With
                 bCrDr = TransactionNatureEnum.Credit
-                bTrnType = TrnTypes.Transfer
+                bTrnType = TrnTypesEnum.Transfer
             End If
 
             objGlPl = New bGLPL
@@ -492,7 +492,7 @@ Public Class bTrnAdvanceDetails
                     With objTrn
                         .AcType = AcType(objAcMAster.Acno)
                         .CrDr = bCrDr
-                        .TrnType = TrnTypes.NewLoanLedgerfees
+                        .TrnType = TrnTypesEnum.NewLoanLedgerfees
                         .AcNo = objAcMAster.Acno
                         .Particulars = Particulars
                         .Supervisor = mOperator

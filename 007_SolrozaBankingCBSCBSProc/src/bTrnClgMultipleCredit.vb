@@ -355,7 +355,7 @@ Public Class bTrnClgMultipleCredit
                     End If
                     ' Allowed: the global, loan, operative and term-deposit base types, plus the
                     ' current GL sub-head account type. Any other account adds Msg0145.
-                    If .BaseType = eBaseTypes.btGlobal Or .BaseType = eBaseTypes.btLoan Or .BaseType = eBaseTypes.btOperative Or .BaseType = eBaseTypes.btTermDeposit Or .AcType = eAcTypes.actypeCurGLSubHead Then
+                    If .BaseType = BaseTypeEnum.btGlobal Or .BaseType = BaseTypeEnum.btLoans Or .BaseType = BaseTypeEnum.btOperative Or .BaseType = BaseTypeEnum.btTermDeposit Or .AcType = EnumBaseAcTypes.actypeCurGLSubHead Then
                         'Deposit Accounts
                     Else 'Other Accounts
                         IsValidAccount = False

@@ -409,14 +409,14 @@ ExitLine:
                 Me.Supervisor = pnSpr
                 Me.AuthoriseNode = pNodeId
                 If pntPassReject = TransactionPassRejectEnum.Pass Then
-                    Me.Status = TransactionStatus.Pass
+                    Me.Status = TransactionStatusEnum.Pass
                     ' Edit mode saves through RecordChanges, so the supervisor's decision is
                     ' written to change history.
                     If Me.InsertUpdateRecord(DataUpdateEnum.Update) Then
                         PassReject = True
                     End If
                 ElseIf pntPassReject = TransactionPassRejectEnum.Reject Then
-                    Me.Status = TransactionStatus.Rejected
+                    Me.Status = TransactionStatusEnum.Rejected
                     If Me.InsertUpdateRecord(DataUpdateEnum.Update) Then
 
                         PassReject = True
@@ -485,7 +485,7 @@ ExitProc:
                 If Not Me.IsUpdate Then
                     rsTmp = objtds.GetRecord(GlPlAcNo, Nothing)
                     If rsTmp.Rows.Count <> 0 Then
-                        If Not IsDBNull(rsTmp.Rows(0)("Status")) And rsTmp.Rows(0)("Status") <> TransactionStatus.Rejected Then
+                        If Not IsDBNull(rsTmp.Rows(0)("Status")) And rsTmp.Rows(0)("Status") <> TransactionStatusEnum.Rejected Then
                             IsValid = False
                             ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource2, "Msg0003") & "|"
                         End If

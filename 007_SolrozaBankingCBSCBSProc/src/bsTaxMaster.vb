@@ -166,7 +166,7 @@ Public Class bsTaxMaster
             If mvarGLAcNo > 0 Then
                 ' The GL account must be an expenditure account and a general node. Both failures
                 ' give the same message.
-                If gBaseType(mvarGLAcNo) <> eBaseType.eExpenditure Then
+                If gBaseType(mvarGLAcNo) <> BaseTypeEnum.Expense Then
                     ErrMsg = GetBusinessMessage(BusinessResource.CommonResource, "Msg1385") & "|"
                     Exit Function
                 End If

@@ -135,7 +135,7 @@ Partial Public Class uCleringTransactions
                 GoTo ErrorLine
             End If
 
-            If mvarStatus = basEnum.TransactionStatus.Cleared Then
+            If mvarStatus = TransactionStatusEnum.Cleared Then
                 PassTrn = False
                 ErrorStr = GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0261") & "|"
                 GoTo ErrorLine
@@ -208,11 +208,11 @@ Partial Public Class uCleringTransactions
 
             ' Taken together, this check and the next one run setLoanRecValues for every Paid_Loan
             ' voucher, with or without vGlobalAutho.
-            If blnSpecialManagementVoucherAuth = True And Me.VoucherType = basEnum.VoucherTypes.Paid_Loan Then
+            If blnSpecialManagementVoucherAuth = True And Me.VoucherType = VoucherTypesEnum.Paid_Loan Then
                 setLoanRecValues()
             End If
 
-            If blnSpecialManagementVoucherAuth = False And Me.VoucherType = basEnum.VoucherTypes.Paid_Loan Then
+            If blnSpecialManagementVoucherAuth = False And Me.VoucherType = VoucherTypesEnum.Paid_Loan Then
                 setLoanRecValues()
             End If
 
@@ -227,7 +227,7 @@ Partial Public Class uCleringTransactions
             Else
                 ' Loan shadow values and the disbursement schedule are touched only after the
                 ' voucher row has saved.
-                If Me.VoucherType = basEnum.VoucherTypes.Paid_Loan Then
+                If Me.VoucherType = VoucherTypesEnum.Paid_Loan Then
 
                     Success = objTrans.UpdateShadowValuesInLoan(1, Me.mvarAcNo, Me.mvarLoanRecPrinciple, Me.mvarLoanRecInterest, Me.mvarLoanRecCharges, Me.mvarLoanRecPenal)
                     Success = MarkUsedAmountInDisbSchd(1)
@@ -310,7 +310,7 @@ ErrorLine:
             ' A rejected voucher is stored as authorised and cleared. PassTrn then refuses it
             ' through its cleared check, and RejectTrn through its authorised check.
             Me.Authorised = AuthorisedEnum.Authorised
-            Me.Status = basEnum.TransactionStatus.Cleared
+            Me.Status = TransactionStatusEnum.Cleared
 
             ' drMain points back at the loaded row, so FillRs writes the reject details into the
             ' table that InsertUpdateRecord saves.

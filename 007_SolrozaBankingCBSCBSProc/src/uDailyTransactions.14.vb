@@ -139,7 +139,7 @@ LANVOVEXExit:
             SaveDepositDetailsBeforeUpdation = True
             ' Only fixed deposits posted with one of the listed voucher types get the old deposit
             ' values recorded. Anything else returns True without writing.
-            If gBaseType(AcNo) = enuAccType.FixedDeposit Then ' -----1
+            If gBaseType(AcNo) = BaseTypeEnum.FixedDeposit Then ' -----1
                 If VoucherType = EnumClass.VoucherTypesEnum.Fixed_Dep_Cr Or VoucherType = EnumClass.VoucherTypesEnum.Reinvestment _
                 OrElse VoucherType = EnumClass.VoucherTypesEnum.Intt_Credit OrElse VoucherType = EnumClass.VoucherTypesEnum.Reinvestment_Principal _
                 OrElse VoucherType = EnumClass.VoucherTypesEnum.Fixed_Dep_Intt_Cr OrElse VoucherType = EnumClass.VoucherTypesEnum.FDCumInttTransferInSB Then

@@ -399,7 +399,7 @@ Partial Public Class uDailyTransactions
         Dim PendingOffLineAmount As Decimal
         Dim OffLineBankLimit As Decimal
         Dim OffLineBranchLimit As Decimal
-        Dim HostID As HostEnum
+        Dim HostID As CBSData.dCommon.HostEnum
         Dim Balance As Decimal
         Try
             Ans = IsBranchOffLine(OffLineBankLimit, PendingOffLineAmount, OffLineBranchLimit, HostID)
@@ -415,14 +415,14 @@ Partial Public Class uDailyTransactions
                 ' Bank host: 13000 plus limit 1000 gives 14000. With pending 3000 and branch limit
                 ' 5000, 14000 exceeds 8000, so 11000 remains. If it exceeds only the branch limit,
                 ' it is capped at the branch limit.
-                If HostID = HostEnum.Bank Then
+                If HostID = CBSData.dCommon.HostEnum.eHostBank Then
                     AvailableOffLimits = Balance + OffLineBankLimit
                     If AvailableOffLimits > (PendingOffLineAmount + OffLineBranchLimit) Then
                         AvailableOffLimits = AvailableOffLimits - PendingOffLineAmount
                     ElseIf AvailableOffLimits > OffLineBranchLimit Then
                         AvailableOffLimits = OffLineBranchLimit
                     End If
-                ElseIf HostID = HostEnum.Branch Then
+                ElseIf HostID = CBSData.dCommon.HostEnum.eHostBranch Then
                     ' Branch host: the branch limit is subtracted and the bank limit added, then
                     ' the result is capped at pending plus bank limit.
                     AvailableOffLimits = Balance - OffLineBranchLimit + OffLineBankLimit
@@ -447,7 +447,7 @@ Partial Public Class uDailyTransactions
     ''' Leaves every ByRef value unchanged and returns False when the account's branch is not
     ''' offline. Otherwise it fills the pending total, both limits and the host side.
     ''' </summary>
-    Public Function IsBranchOffLine(ByRef PendingOffLineAmount As Decimal, ByRef OffLineBankLimit As Decimal, ByRef OffLineBranchLimit As Decimal, ByRef HostID As HostEnum) As Boolean
+    Public Function IsBranchOffLine(ByRef PendingOffLineAmount As Decimal, ByRef OffLineBankLimit As Decimal, ByRef OffLineBranchLimit As Decimal, ByRef HostID As CBSData.dCommon.HostEnum) As Boolean
         Dim ans As Boolean
         Dim ObjdDailyTransactions As New dDailytransactions
         Dim BranchOffLineLimit As New bOfflineLimits
@@ -478,9 +478,9 @@ Partial Public Class uDailyTransactions
             ' The host is Branch when the account belongs to a branch other than the posting
             ' branch.
             If gBranchCode(mvarAcNo) <> mvarBranchCode Then
-                HostID = HostEnum.Branch
+                HostID = CBSData.dCommon.HostEnum.eHostBranch
             Else
-                HostID = HostEnum.Bank
+                HostID = CBSData.dCommon.HostEnum.eHostBank
             End If
             IsBranchOffLine = ans
             Exit Function
