@@ -275,9 +275,6 @@ Public Class EnumClass
         GLCash
         GL
         PL
-        eDeposits
-        eLocker
-        ACCOUNT_TYPE_CASHCREDIT
     End Enum
 
     Public Enum AccountTypesEnum
@@ -7145,6 +7142,8 @@ Public Class EnumClass
 
     Public Enum enumTransationModuleType
         OpenFD
+    End Enum
+
     Public Enum BillKind
         OwnBranch
         OtherBranch
