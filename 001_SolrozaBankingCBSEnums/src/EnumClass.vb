@@ -843,6 +843,10 @@ Public Class EnumClass
         NomineesBank
         SYNOROBank
         ZALLETOKar
+        SCB
+        SCB1
+        NonScheduledBanks
+        CreditCoOperativeSociety
         TalleVex
         FennoMex
         CyvaZa
@@ -1090,6 +1094,7 @@ Public Class EnumClass
         IslamicBank
         TortezaCentralCoOpBank
         JuspayPayGate
+        Insurance
         enmBankNature_BranchBanking
         Islamic_Afghani
         IBA
@@ -1295,8 +1300,14 @@ Public Class EnumClass
         TrustCC
         CorporateHouseCC
         HighNetworthIndCC
+        Saving
+        Current
+        DemandLoan
         S_GODOWN
         INVENTORY
+        btGlobal
+        btOperative
+        btTermDeposit
     End Enum
 
     Public Enum BCPOStatusEnum
@@ -2733,6 +2744,7 @@ Public Class EnumClass
 
     Public Enum EnumBaseAcTypes
         CashCredit
+        actypeCurGLSubHead
     End Enum
 
     Public Enum enumChargeReason
@@ -2923,6 +2935,7 @@ Public Class EnumClass
 
     Public Enum EnumVoucherTypes
         Cash
+        InterestDistribution
     End Enum
 
     Public Enum eRequestID
@@ -3146,6 +3159,7 @@ Public Class EnumClass
 
     Public Enum GLAccountNatureEnum
         Liability
+        Transit
     End Enum
 
     Public Enum GLPLAccountNatureEnum
@@ -3355,6 +3369,8 @@ Public Class EnumClass
         Rates_IOCrRate
         Com
         Daily
+        PenalAmountRate
+        PenalIntRate
     End Enum
 
     Public Enum InterestTransEnum
@@ -3467,6 +3483,7 @@ Public Class EnumClass
 
     Public Enum LimitTypeEnum
         Fund_Based
+        Separate
     End Enum
 
     Public Enum LoanAccountStatusEnum
@@ -5474,6 +5491,9 @@ Public Class EnumClass
         Reversed
         Varified
         Delete
+        Pass
+        Rejected
+        Cleared
     End Enum
 
     Public Enum TransactionsTypeEnum
@@ -5953,6 +5973,8 @@ Public Class EnumClass
         effect
         Cleared
         Cash
+        PurchaseOfDemandDraft
+        TransferWithdraw
     End Enum
 
     Public Enum TransTypesEnum
@@ -6042,6 +6064,11 @@ Public Class EnumClass
 
     Public Enum TrnTypesEnum
         CashPayment
+        Charges
+        LoanCharges
+        LoanInsuranceChg
+        Transfer
+        NewLoanLedgerfees
     End Enum
 
     Public Enum TrueFalseEnum
@@ -6963,10 +6990,14 @@ Public Class EnumClass
         PtrCommCash
         TellerClosingCashTfr
         VchType_ContraCash
+        pwdCashTrn
+        ServiceChargesRemIncomeVoucher
         TransactionRestrictedForNPAManualBatch
         Cheque
         ClgOutward_Outwd
         iVT_ReleaseVoucher
+        InterBranchAccounting
+        Paid_Loan
     End Enum
 
     Public Enum WanConnectionEnum
@@ -6983,6 +7014,247 @@ Public Class EnumClass
     Public Enum YesNoEnum
         No = 0
         Yes = 1
+    End Enum
+
+    ' Enums that 008 callers (files dD..dL, issue 8) use and no file held. Values are set only
+    ' where the calling code shows them.
+
+    Public Enum BankAudit
+        Audit
+    End Enum
+
+    Public Enum BranchAcType
+        HOAcct
+        HOATMACct
+    End Enum
+
+    ' D.CrDr codes the day-book selection filters on.
+    Public Enum DailyType
+        Debits
+        Credits
+        TDCash
+        TDTrans
+    End Enum
+
+    ' Direction a suspicious-transaction search filters on (crdr 1-3 credit, 4-6 debit).
+    Public Enum eTranType
+        Credit = 1
+        Debit = 2
+    End Enum
+
+    ' Kind a suspicious-transaction search filters on (crdr 1/4 cash, 2/5 clearing, 3/6 transfer).
+    Public Enum eTrnType
+        Cash = 1
+        Clearing = 2
+        Transfer = 3
+    End Enum
+
+    Public Enum EnumLoanBaseType
+        AccountCash
+    End Enum
+
+    ' Selection of the CC/OD/loan interest-paid list: NPA keeps drinterestind 2, Standard the rest.
+    Public Enum EnumNPA
+        All
+        NPA
+        Standard
+    End Enum
+
+    Public Enum enumSTRepType
+        BalanceSheet
+        ProfitAndLoss
+    End Enum
+
+    Public Enum enuTableCodeForChangeHist
+        AccountMaster
+    End Enum
+
+    ' VoucherTakenFrom codes of vouchers the scroll summaries leave out or pick.
+    Public Enum FundsTakenFrom
+        BatchTransfer
+        RemitPaid
+        DeptToDept
+    End Enum
+
+    ' FundsTrf flag of a day-ledger row (nvl(fundstrf,0)=1 marks a funds transfer) and the
+    ' voucher type of a department-to-department cash transfer.
+    Public Enum FundsTransferType
+        None = 0
+        FunsTrf = 1
+        DepToDeptCashTrf
+    End Enum
+
+    Public Enum PrintAdvice
+        no = 0
+    End Enum
+
+    Public Enum ReportNames
+        rptBlank
+        CustomerLiabilityRegister
+        CustomerTotLiabilitySec
+        CustomerTotLiabilityAll
+    End Enum
+
+    Public Enum TRAN
+        GuaranteeSanctionVerifyReject
+    End Enum
+
+    ' Debit crdr codes: 4 cash, 5 clearing, 6 transfer.
+    Public Enum TransactionDrCr
+        CashDR = 4
+        TransferDR = 6
+    End Enum
+
+    ' Code of a day-end step (dayendprocessmst.code). No caller names a step; the codes are the
+    ' table's, so only the empty value is named here.
+    Public Enum DayEndProcessInd
+        None = 0
+    End Enum
+
+    ' Process whose uploaded files are checked (ProcessType of FileCheckingParameter and
+    ' ValidExtension). No caller names a process; only the empty value is named here.
+    Public Enum UploadProcessType
+        None = 0
+    ' Enums that 007 callers (files bs..bz, u and the rest, issue 15) use and no file held.
+    ' EnumDebitTo: the CreditTO codes of a standing instruction (siExecuteARS tests the same codes as numbers).
+    Public Enum EnumDebitTo
+        Account = 1
+        MTTT = 2
+        DemandDraft = 3
+        PayOrder = 4
+        RTGS = 5
+        HeadOffice = 6
+        IIFTSB
+    End Enum
+
+    ' FixedVariable of a standing instruction: 1 is a fixed amount (bStandingInstruction.IsValid).
+    Public Enum eSIAmountInstructions
+        eAmount = 1
+        eBalanceMinimum
+    End Enum
+
+    ' CreditTO of a standing instruction: 2 holds for clearance (locker), 3 pays a third party.
+    Public Enum eSIAutoCreditDebit
+        eLiabilitySuspense = 2
+        eOtherAccountPayment = 3
+    End Enum
+
+    Public Enum AccountModuleCodeEnum
+        Clearing
+    End Enum
+
+    Public Class BankConstantEnum
+        Public Enum SBAnkConstants
+            bnkSellanix
+            bnkFields
+            bnkZenvifen
+            bnkTelvobex
+            bnkHealth
+        End Enum
+    End Class
+
+    Public Class BusinessEnums
+        Public Enum RecordStatus
+            Rejected
+        End Enum
+    End Class
+
+    Public Enum CustomerOpStatus
+        CUSTSTATUSOPERATIVE
+    End Enum
+
+    Public Enum EnumICC
+        RemitChq
+    End Enum
+
+    Public Enum EnumLienStatus
+        LIEN_MARK
+    End Enum
+
+    Public Enum EnumOnOff
+        [On]
+    End Enum
+
+    Public Enum EnumServicePremType
+        CalculatedComm
+        Exchange
+    End Enum
+
+    Public Class GeneralEnum
+        Public Enum OperationalOrNot
+            Death
+        End Enum
+        Public Enum SuspendedOrNot
+            Death
+        End Enum
+    End Class
+
+    Public Enum IsVarTrue
+        IsVarFalse
+    End Enum
+
+    Public Enum LimitLoanBase
+        LimitCrLine
+    End Enum
+
+    Public Enum LimitSecurity
+        UnSecurity
+    End Enum
+
+    Public Enum LoanAppSanctionStatus
+        ApplSanctioned
+        ApplInactive
+    End Enum
+
+    Public Enum LoanDetailsRecType
+        ValueOf_ShadowLoan
+    End Enum
+
+    Public Enum PL_Level
+        None
+    End Enum
+
+    Public Enum RemitTransType
+        Payment
+    End Enum
+
+    Public Enum TDIntRepatMat
+        heExternal
+    End Enum
+
+    Public Enum TimerMasterStatus
+        SetThirdTimer
+    End Enum
+
+    Public Enum TrnParticular
+        RDVoucher
+        RDContraVoucher
+    End Enum
+
+    Public Enum TrnUtilityTypes
+        None
+    End Enum
+
+    Public Class basEnum
+        ' ReceivedInd 9 marks salary-due rows whose transactions were withdrawn (uCleringTransactions).
+        Public Enum LoanPaymentScheduleFlag
+            ReceivedInd_TransactionsWithdrawn = 9
+        End Enum
+        Public Enum PassingLimitType
+            CashLimit
+        End Enum
+    End Class
+
+    Public Enum eIBTransaction
+        NonIB
+    End Enum
+
+    Public Enum eNodeType
+        eGeneral
+    End Enum
+
+    Public Enum enumTransationModuleType
+        OpenFD
     End Enum
 
     Public Enum BillKind

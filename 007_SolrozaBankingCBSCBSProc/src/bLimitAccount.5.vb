@@ -314,7 +314,7 @@ Exit_Part:
                 Else
                     bInsuranceReqd = False
                 End If
-                If dbStatistics.BaseCode = enumBaseRBI.Clean Then
+                If dbStatistics.BaseCode = EnumClass.enumBaseRBI.Clean Then
                     IsCleanSecurity = True
                 End If
             End If

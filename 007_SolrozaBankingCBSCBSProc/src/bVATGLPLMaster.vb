@@ -405,18 +405,18 @@ ExitLine:
             mWorkingDate = gWorkingDateOfHO()
             PassReject = False
             If Me.GetRecord(pGLPLAcNo) Then
-                Me.IsAuthorised = TransactionAuthorise.Authorised
+                Me.IsAuthorised = TransactionAuthoriseEnum.Authorised
                 Me.Supervisor = pnSpr
                 Me.AuthoriseNode = pNodeId
                 If pntPassReject = TransactionPassRejectEnum.Pass Then
-                    Me.Status = TransactionStatus.Pass
+                    Me.Status = TransactionStatusEnum.Pass
                     ' Edit mode saves through RecordChanges, so the supervisor's decision is
                     ' written to change history.
                     If Me.InsertUpdateRecord(DataUpdateEnum.Update) Then
                         PassReject = True
                     End If
                 ElseIf pntPassReject = TransactionPassRejectEnum.Reject Then
-                    Me.Status = TransactionStatus.Rejected
+                    Me.Status = TransactionStatusEnum.Rejected
                     If Me.InsertUpdateRecord(DataUpdateEnum.Update) Then
 
                         PassReject = True
@@ -448,7 +448,7 @@ ExitProc:
             objAccount = New bAccounts
             objtds = New dVATGLPLMaster()
             If objAccount.GetRecord(GlPlAcNo, Nothing, 0, 0, True, True) Then
-                If objAccount.BaseType = AccountBaseType.GLPL Then
+                If objAccount.BaseType = BaseTypeEnum.GLPL Then
                     'VALID GLHEADACNO
                     If objAccount.IsValidAccount Then
                     Else
@@ -464,7 +464,7 @@ ExitProc:
                 IsValid = False
             End If
             If objAccount.GetRecord(AcNoForCredit, Nothing, 0, 0, True, True) Then
-                If objAccount.BaseType = AccountBaseType.GLPL Then
+                If objAccount.BaseType = BaseTypeEnum.GLPL Then
                     'VALID GLHEADACNO
                     If objAccount.IsValidAccount Then
                     Else
@@ -485,7 +485,7 @@ ExitProc:
                 If Not Me.IsUpdate Then
                     rsTmp = objtds.GetRecord(GlPlAcNo, Nothing)
                     If rsTmp.Rows.Count <> 0 Then
-                        If Not IsDBNull(rsTmp.Rows(0)("Status")) And rsTmp.Rows(0)("Status") <> TransactionStatus.Rejected Then
+                        If Not IsDBNull(rsTmp.Rows(0)("Status")) And rsTmp.Rows(0)("Status") <> TransactionStatusEnum.Rejected Then
                             IsValid = False
                             ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource2, "Msg0003") & "|"
                         End If

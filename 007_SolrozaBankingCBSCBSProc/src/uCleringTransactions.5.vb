@@ -34,15 +34,15 @@ Partial Public Class uCleringTransactions
                     If dRow.Item("clgtype") > 0 Then
 
                         Select Case Val(dRow.Item("clgtype"))
-                            Case iCBSPrimeUtilities.basEnum.ClearingTypes.Normal
+                            Case EnumClearingTypes.Normal
                                 StrGetUnAuthorisedListForDayEnd &= "Normal Clearing^"
-                            Case iCBSPrimeUtilities.basEnum.ClearingTypes.Second
+                            Case EnumClearingTypes.Second
                                 StrGetUnAuthorisedListForDayEnd &= "Clearing Type-2^"
-                            Case iCBSPrimeUtilities.basEnum.ClearingTypes.HighValue
+                            Case EnumClearingTypes.HighValue
                                 StrGetUnAuthorisedListForDayEnd &= "HighValue^"
-                            Case iCBSPrimeUtilities.basEnum.ClearingTypes.Instrument
+                            Case EnumClearingTypes.Instrument
                                 StrGetUnAuthorisedListForDayEnd &= "Instrument^"
-                            Case iCBSPrimeUtilities.basEnum.ClearingTypes.Special
+                            Case EnumClearingTypes.Special
                                 StrGetUnAuthorisedListForDayEnd &= "Special^"
                         End Select
                     End If
@@ -129,13 +129,13 @@ Partial Public Class uCleringTransactions
             End If
 
             ' A voucher that is already authorised cannot be passed again.
-            If mvarAuthorised = basEnum.AuthoriseCode.Authorised Then
+            If mvarAuthorised = AuthorisedEnum.Authorised Then
                 PassTrn = False
                 ErrorStr = GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0260") & "|"
                 GoTo ErrorLine
             End If
 
-            If mvarStatus = basEnum.TransactionStatus.Cleared Then
+            If mvarStatus = TransactionStatusEnum.Cleared Then
                 PassTrn = False
                 ErrorStr = GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0261") & "|"
                 GoTo ErrorLine
@@ -204,15 +204,15 @@ Partial Public Class uCleringTransactions
             mvarAuthorisationNode = lngSLastNode
 
             mvarAuthorisationTime = Now
-            mvarAuthorised = basEnum.AuthoriseCode.Authorised
+            mvarAuthorised = AuthorisedEnum.Authorised
 
             ' Taken together, this check and the next one run setLoanRecValues for every Paid_Loan
             ' voucher, with or without vGlobalAutho.
-            If blnSpecialManagementVoucherAuth = True And Me.VoucherType = basEnum.VoucherTypes.Paid_Loan Then
+            If blnSpecialManagementVoucherAuth = True And Me.VoucherType = VoucherTypesEnum.Paid_Loan Then
                 setLoanRecValues()
             End If
 
-            If blnSpecialManagementVoucherAuth = False And Me.VoucherType = basEnum.VoucherTypes.Paid_Loan Then
+            If blnSpecialManagementVoucherAuth = False And Me.VoucherType = VoucherTypesEnum.Paid_Loan Then
                 setLoanRecValues()
             End If
 
@@ -227,7 +227,7 @@ Partial Public Class uCleringTransactions
             Else
                 ' Loan shadow values and the disbursement schedule are touched only after the
                 ' voucher row has saved.
-                If Me.VoucherType = basEnum.VoucherTypes.Paid_Loan Then
+                If Me.VoucherType = VoucherTypesEnum.Paid_Loan Then
 
                     Success = objTrans.UpdateShadowValuesInLoan(1, Me.mvarAcNo, Me.mvarLoanRecPrinciple, Me.mvarLoanRecInterest, Me.mvarLoanRecCharges, Me.mvarLoanRecPenal)
                     Success = MarkUsedAmountInDisbSchd(1)
@@ -291,7 +291,7 @@ ErrorLine:
             End If
 
             ' An authorised voucher cannot be rejected.
-            If mvarAuthorised = basEnum.AuthoriseCode.Authorised Then
+            If mvarAuthorised = AuthorisedEnum.Authorised Then
                 RejectTrn = False
                 ErrorStr = GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0260")
                 GoTo ErrorLine
@@ -309,8 +309,8 @@ ErrorLine:
             Me.AuthorisationTime = Now
             ' A rejected voucher is stored as authorised and cleared. PassTrn then refuses it
             ' through its cleared check, and RejectTrn through its authorised check.
-            Me.Authorised = basEnum.AuthoriseCode.Authorised
-            Me.Status = basEnum.TransactionStatus.Cleared
+            Me.Authorised = AuthorisedEnum.Authorised
+            Me.Status = TransactionStatusEnum.Cleared
 
             ' drMain points back at the loaded row, so FillRs writes the reject details into the
             ' table that InsertUpdateRecord saves.
