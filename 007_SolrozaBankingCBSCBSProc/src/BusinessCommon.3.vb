@@ -273,13 +273,13 @@ Partial Public Class BusinessCommon
                         ObjAccounts = New dAccounts
                         dtininterest = ObjAccounts.GetAcOpeningDate(dblAcno)
 
-                        shtNoOfDaysComputed = objLAccTP.DRIntPeriod(Me.gAcProduct(dblAcno), Me.gAcCurrency(dblAcno))
+                        shtNoOfDaysComputed = objLAccTP.DRIntPeriod(Me.gAccountType(dblAcno), Me.gAcCurrency(dblAcno))
 
                         ' A zero period is treated as one day, so the minimum-period end below
                         ' is never before the opening date.
                         If shtNoOfDaysComputed = 0 Then shtNoOfDaysComputed = 1
 
-                        If objLAccTP.IsGoldMaxplus(Me.gAcProduct(dblAcno), Me.gAcCurrency(dblAcno)) Then
+                        If objLAccTP.IsGoldMaxplus(Me.gAccountType(dblAcno), Me.gAcCurrency(dblAcno)) Then
 
                             If bytProductNature = EnumClass.AccountTypeEnum.TermLoan Then
                                 If DateDiff(DateInterval.Day, CDate(dtininterest), dtWorkingDate) < shtNoOfDaysComputed Then
@@ -333,7 +333,7 @@ Partial Public Class BusinessCommon
 
                     ' Branch, account and product are each passed twice as from and to,
                     ' limiting the run to this one account.
-                    drLoan = .sSetdataRowForLoanInt(dtWorkingDate, Me.gBranchCode(dblAcno), Me.gBranchCode(dblAcno), basGen.GetDoubleValue(dblAcno), basGen.GetDoubleValue(dblAcno), Me.gAcProduct(dblAcno), Me.gAcProduct(dblAcno), False, False, 1, False)
+                    drLoan = .sSetdataRowForLoanInt(dtWorkingDate, Me.gBranchCode(dblAcno), Me.gBranchCode(dblAcno), basGen.GetDoubleValue(dblAcno), basGen.GetDoubleValue(dblAcno), Me.gAccountType(dblAcno), Me.gAccountType(dblAcno), False, False, 1, False)
 
                     .drLoan = drLoan
                     .fFindLoanInt(dblAcno, False)
@@ -372,7 +372,7 @@ Partial Public Class BusinessCommon
                     .ChkValueDate = False
                     .AllowPrinting = 0
                     .ChkDebit = 1
-                    drAdvInt = .sSetdataRowForAdvInt(dtWorkingDate, Me.gBranchCode(dblAcno), Me.gBranchCode(dblAcno), basGen.GetDoubleValue(dblAcno), basGen.GetDoubleValue(dblAcno), Me.gAcProduct(dblAcno), Me.gAcProduct(dblAcno), False, False, 2)
+                    drAdvInt = .sSetdataRowForAdvInt(dtWorkingDate, Me.gBranchCode(dblAcno), Me.gBranchCode(dblAcno), basGen.GetDoubleValue(dblAcno), basGen.GetDoubleValue(dblAcno), Me.gAccountType(dblAcno), Me.gAccountType(dblAcno), False, False, 2)
 
                     .drLoan = drAdvInt
                     .fFindLoanInt(dblAcno, False)
@@ -406,7 +406,7 @@ Partial Public Class BusinessCommon
                     End If
                     .dblTDBatchNumber = dblTDbatchnumber
                     .dblscrollId = dblscrollId
-                    .fBrAcTypeWise(Me.gAcProduct(dblAcno), Me.gAcProduct(dblAcno), "", False, Date.MinValue, Date.MinValue)
+                    .fBrAcTypeWise(Me.gAccountType(dblAcno), Me.gAccountType(dblAcno), "", False, Date.MinValue, Date.MinValue)
                 End With
 
             End If
@@ -454,7 +454,7 @@ Partial Public Class BusinessCommon
                     .dblscrollId = dblscrollId
                     .mvarBasetype = bytBaseType
                     .mVarWorkingDate = dtWorkingDate
-                    .fBrAcTypeWise(Me.gAcProduct(dblAcno), Me.gAcProduct(dblAcno), "", False, Date.MinValue, Date.MinValue)
+                    .fBrAcTypeWise(Me.gAccountType(dblAcno), Me.gAccountType(dblAcno), "", False, Date.MinValue, Date.MinValue)
                 End With
 
             End If

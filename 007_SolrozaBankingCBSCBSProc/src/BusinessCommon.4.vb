@@ -122,7 +122,7 @@ Partial Public Class BusinessCommon
                                     .Authorised = YesNoEnum.Yes
                                     .DenominationFlag = 0
                                     If objDaily.Amount <> 0 Then
-                                        If Not objDaily.InsertUpdateRecord(DataUpdateEnum.InsertMode) Then
+                                        If Not objDaily.InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                             strError = "Error While Insert Voucher"
                                             Return False
                                         Else
@@ -140,7 +140,7 @@ Partial Public Class BusinessCommon
                                     .AcNo = dblchargesINTPayableAcno
                                     .CrDr = TransactionNatureEnum.Credit
                                     If objDaily.Amount <> 0 Then
-                                        If Not objDaily.InsertUpdateRecord(DataUpdateEnum.InsertMode) Then
+                                        If Not objDaily.InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                             strError = "Error While Insert Voucher"
                                             Return False
                                         Else
@@ -194,7 +194,7 @@ Partial Public Class BusinessCommon
                                 .Authorised = YesNoEnum.Yes
                                 .DenominationFlag = 0
                                 If objDaily.Amount <> 0 Then
-                                    If Not objDaily.InsertUpdateRecord(DataUpdateEnum.InsertMode) Then
+                                    If Not objDaily.InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                         strError = "Error While Insert Voucher"
                                         Return False
                                     Else
@@ -218,7 +218,7 @@ Partial Public Class BusinessCommon
                                     objLoanDetails = New bLoanDetails
                                     If objLoanDetails.GetRecord(objAcMast.Acno) Then
                                         objLoanDetails.DueCharges = CDec(objLoanDetails.DueCharges) + CDec(decAmount)
-                                        objLoanDetails.InsertUpdateRecord(DataUpdateEnum.UpdateMode)
+                                        objLoanDetails.InsertUpdateRecord(DataUpdateEnum.Update)
                                     End If
                                 End If
 
@@ -232,13 +232,13 @@ Partial Public Class BusinessCommon
                                 objLoanDetails = New bLoanDetails
                                 If objLoanDetails.GetRecord(objAcMast.Acno) Then
                                     objLoanDetails.DueSilentCharges = CDec(objLoanDetails.DueSilentCharges) + CDec(decAmount)
-                                    objLoanDetails.InsertUpdateRecord(DataUpdateEnum.UpdateMode)
+                                    objLoanDetails.InsertUpdateRecord(DataUpdateEnum.Update)
                                 End If
                             End If
 
                             ' The account master is saved after any loan details update, carrying
                             ' the increased charge total.
-                            Call objAcMast.InsertUpdateRecord(DataUpdateEnum.UpdateMode)
+                            Call objAcMast.InsertUpdateRecord(DataUpdateEnum.Update)
                         Else
                             Return False
                         End If

@@ -2,7 +2,6 @@ Option Strict Off
 Option Explicit On
 Imports Solroza.Banking.CBS.CBSData
 Imports Solroza.Banking.CBS.Enums
-Imports Solroza.Banking.CBS.Enums
 Imports System.Data.OleDb
 Imports System.Data.SqlClient
 Imports Solroza.Banking.CBS.Enums.EnumClass

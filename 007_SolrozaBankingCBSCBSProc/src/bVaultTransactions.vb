@@ -715,7 +715,7 @@ Partial Public Class bVaultTransactions
                         ' ClosingBalance of 1300.
                         .ClosingBalance = .OpeningBalance + .Credit - .Debit
                     End If
-                    FunctionReturnValue = .InsertUpdateRecord(DataUpdateEnum.UpdateRecord)
+                    FunctionReturnValue = .InsertUpdateRecord(DataUpdateEnum.Update)
                 End If
             End With
 
@@ -897,7 +897,7 @@ Partial Public Class bVaultTransactions
                             FunctionReturnValue = UpdateVaultBalances() 'to update the vault balances
                         End If
                     End If
-                ElseIf UpdateMode = DataUpdateEnum.UpdateRecord Then
+                ElseIf UpdateMode = DataUpdateEnum.Update Then
                     ' Each UpdateRecord call adds the full saved counts to the balance again.
                     ' Nothing is subtracted for the previous values first, so two calls move the
                     ' vault twice.
