@@ -843,6 +843,10 @@ Public Class EnumClass
         NomineesBank
         SYNOROBank
         ZALLETOKar
+        SCB
+        SCB1
+        NonScheduledBanks
+        CreditCoOperativeSociety
         TalleVex
         FennoMex
         CyvaZa
@@ -1296,6 +1300,9 @@ Public Class EnumClass
         TrustCC
         CorporateHouseCC
         HighNetworthIndCC
+        Saving
+        Current
+        DemandLoan
         S_GODOWN
         INVENTORY
         btGlobal
@@ -2928,6 +2935,7 @@ Public Class EnumClass
 
     Public Enum EnumVoucherTypes
         Cash
+        InterestDistribution
     End Enum
 
     Public Enum eRequestID
@@ -3151,6 +3159,7 @@ Public Class EnumClass
 
     Public Enum GLAccountNatureEnum
         Liability
+        Transit
     End Enum
 
     Public Enum GLPLAccountNatureEnum
@@ -3360,6 +3369,8 @@ Public Class EnumClass
         Rates_IOCrRate
         Com
         Daily
+        PenalAmountRate
+        PenalIntRate
     End Enum
 
     Public Enum InterestTransEnum
@@ -3472,6 +3483,7 @@ Public Class EnumClass
 
     Public Enum LimitTypeEnum
         Fund_Based
+        Separate
     End Enum
 
     Public Enum LoanAccountStatusEnum
@@ -6978,6 +6990,8 @@ Public Class EnumClass
         PtrCommCash
         TellerClosingCashTfr
         VchType_ContraCash
+        pwdCashTrn
+        ServiceChargesRemIncomeVoucher
         TransactionRestrictedForNPAManualBatch
         Cheque
         ClgOutward_Outwd
@@ -7002,6 +7016,105 @@ Public Class EnumClass
         Yes = 1
     End Enum
 
+    ' Enums that 008 callers (files dD..dL, issue 8) use and no file held. Values are set only
+    ' where the calling code shows them.
+
+    Public Enum BankAudit
+        Audit
+    End Enum
+
+    Public Enum BranchAcType
+        HOAcct
+        HOATMACct
+    End Enum
+
+    ' D.CrDr codes the day-book selection filters on.
+    Public Enum DailyType
+        Debits
+        Credits
+        TDCash
+        TDTrans
+    End Enum
+
+    ' Direction a suspicious-transaction search filters on (crdr 1-3 credit, 4-6 debit).
+    Public Enum eTranType
+        Credit = 1
+        Debit = 2
+    End Enum
+
+    ' Kind a suspicious-transaction search filters on (crdr 1/4 cash, 2/5 clearing, 3/6 transfer).
+    Public Enum eTrnType
+        Cash = 1
+        Clearing = 2
+        Transfer = 3
+    End Enum
+
+    Public Enum EnumLoanBaseType
+        AccountCash
+    End Enum
+
+    ' Selection of the CC/OD/loan interest-paid list: NPA keeps drinterestind 2, Standard the rest.
+    Public Enum EnumNPA
+        All
+        NPA
+        Standard
+    End Enum
+
+    Public Enum enumSTRepType
+        BalanceSheet
+        ProfitAndLoss
+    End Enum
+
+    Public Enum enuTableCodeForChangeHist
+        AccountMaster
+    End Enum
+
+    ' VoucherTakenFrom codes of vouchers the scroll summaries leave out or pick.
+    Public Enum FundsTakenFrom
+        BatchTransfer
+        RemitPaid
+        DeptToDept
+    End Enum
+
+    ' FundsTrf flag of a day-ledger row (nvl(fundstrf,0)=1 marks a funds transfer) and the
+    ' voucher type of a department-to-department cash transfer.
+    Public Enum FundsTransferType
+        None = 0
+        FunsTrf = 1
+        DepToDeptCashTrf
+    End Enum
+
+    Public Enum PrintAdvice
+        no = 0
+    End Enum
+
+    Public Enum ReportNames
+        rptBlank
+        CustomerLiabilityRegister
+        CustomerTotLiabilitySec
+        CustomerTotLiabilityAll
+    End Enum
+
+    Public Enum TRAN
+        GuaranteeSanctionVerifyReject
+    End Enum
+
+    ' Debit crdr codes: 4 cash, 5 clearing, 6 transfer.
+    Public Enum TransactionDrCr
+        CashDR = 4
+        TransferDR = 6
+    End Enum
+
+    ' Code of a day-end step (dayendprocessmst.code). No caller names a step; the codes are the
+    ' table's, so only the empty value is named here.
+    Public Enum DayEndProcessInd
+        None = 0
+    End Enum
+
+    ' Process whose uploaded files are checked (ProcessType of FileCheckingParameter and
+    ' ValidExtension). No caller names a process; only the empty value is named here.
+    Public Enum UploadProcessType
+        None = 0
     ' Enums that 007 callers (files bs..bz, u and the rest, issue 15) use and no file held.
     ' EnumDebitTo: the CreditTO codes of a standing instruction (siExecuteARS tests the same codes as numbers).
     Public Enum EnumDebitTo
