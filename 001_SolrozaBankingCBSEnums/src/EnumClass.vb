@@ -7115,6 +7115,8 @@ Public Class EnumClass
     ' ValidExtension). No caller names a process; only the empty value is named here.
     Public Enum UploadProcessType
         None = 0
+    End Enum
+
     ' Enums that 007 callers (files bs..bz, u and the rest, issue 15) use and no file held.
     ' EnumDebitTo: the CreditTO codes of a standing instruction (siExecuteARS tests the same codes as numbers).
     Public Enum EnumDebitTo
