@@ -592,4 +592,46 @@ Partial Public Class bUsers
     End Function
 #End Region
 
+    Private Function GetCorrectionBatchID() As Integer
+        Dim bRunNos As New bRunningNumbers
+        Try
+            GetCorrectionBatchID = bRunNos.NextNumber(EnumClass.RunningNumbersEnum.CorrectionBatchId)
+        Catch ex As Exception
+            Throw basGen.LANVOVEXError(ex, "GetCorrectionBatchID", g_modName)
+        End Try
+    End Function
+
+    ' Writes the OldValue of each field of the correction batch back to the stored user row
+    ' (Reject reloads the record after this, so the reverted values are saved here).
+    Private Function ReverseOldUserValues(ByVal pBatchNo As Integer, ByVal pBranchId As Integer, ByVal pUserCode As Integer, ByVal pSpr As Integer) As Boolean
+        Dim objDB As New Solroza.Banking.CBS.CBSData.dChangeHistory
+        Dim rsData As New Solroza.Banking.CBS.CBSData.dUsers
+        Dim rsOldValues As DataTable
+        Try
+            rsOldValues = objDB.GetListByBatchIdForReversal(pBatchNo, pBranchId, Nothing, Nothing, pUserCode, objDB.GetTableCode("Users"))
+            For Each dr As DataRow In rsOldValues.Rows
+                If dr("FieldName").ToString.ToUpper <> "CODE" AndAlso rsMain.Columns.Contains(dr("FieldName").ToString) Then
+                    rsMain.Rows(0).Item(dr("FieldName").ToString) = dr("OldValue")
+                End If
+            Next
+            ReverseOldUserValues = rsData.InsertUpdateRecord(rsMain)
+        Catch ex As Exception
+            Throw basGen.LANVOVEXError(ex, "ReverseOldUserValues", g_modName)
+        End Try
+    End Function
+
+    ' Gives the passing levels of the operator and the supervisor (found by code, or by alpha
+    ' code when the code is 0). False when either user is not found.
+    Public Function CheckLevels(ByRef pOprLevel As Short, ByRef pSprLevel As Short, ByVal pOprCode As Integer, ByVal pOprAlpha As String, ByVal pSprCode As Integer, ByVal pSprAlpha As String) As Boolean
+        Try
+            If Not If(pOprCode = 0, Find(pOprAlpha), GetRecord(pOprCode)) Then Return False
+            pOprLevel = mvarPassingLevel
+            If Not If(pSprCode = 0, Find(pSprAlpha), GetRecord(pSprCode)) Then Return False
+            pSprLevel = mvarPassingLevel
+            Return True
+        Catch ex As Exception
+            Throw basGen.LANVOVEXError(ex, "CheckLevels", g_modName)
+        End Try
+    End Function
+
 End Class

@@ -32,14 +32,14 @@ Partial Public Class bUsers
             Dim strNewPass As String = ""
 
             If (CBSType = CBSPasswordTypeEnum.cbs_net) Then
-                strOldPass = Me.gFunc.EncryptUserPassword(Trim(pOldPassWord), Me.AlphaCode.ToUpper, General.clsFunctions.eSoftware.User)
-                strNewPass = Me.gFunc.EncryptUserPassword(Trim(pNewPassword), Me.AlphaCode.ToUpper, General.clsFunctions.eSoftware.User)
+                strOldPass = Me.gFunc.EncryptPassword(Trim(pOldPassWord), Me.AlphaCode.ToUpper, General.clsFunctions.eSoftware.swCBS)
+                strNewPass = Me.gFunc.EncryptPassword(Trim(pNewPassword), Me.AlphaCode.ToUpper, General.clsFunctions.eSoftware.swCBS)
             ElseIf (CBSType = CBSPasswordTypeEnum.cbs_vb) Then
 
-                Dim gFunc As New General.oldFunctions
+                Dim gFunc As New General.clsFunctions
 
-                strOldPass = gFunc.Encrypt3Des(Trim(pOldPassWord), General.clsFunctions.eSoftware.User)
-                strNewPass = gFunc.Encrypt3Des(Trim(pNewPassword), General.clsFunctions.eSoftware.User)
+                strOldPass = gFunc.Encrypt3Des(Trim(pOldPassWord), General.clsFunctions.eSoftware.swCBS)
+                strNewPass = gFunc.Encrypt3Des(Trim(pNewPassword), General.clsFunctions.eSoftware.swCBS)
 
                 gFunc = Nothing
 
@@ -85,7 +85,7 @@ Partial Public Class bUsers
                 pBrAlphaCode = pBrAlphaCode & Microsoft.VisualBasic.Right(pBranchCode, 5 - Len(pBrAlphaCode))
             End If
 
-            strPassword = gFunc.Encrypt3Des(Trim(pBrAlphaCode), General.clsFunctions.eSoftware.User)
+            strPassword = gFunc.Encrypt3Des(Trim(pBrAlphaCode), General.clsFunctions.eSoftware.swCBS)
 
             GetRecord(0)
 

@@ -142,7 +142,7 @@ Partial Public Class bUsers
     Public WriteOnly Property Password() As String
         Set(ByVal Value As String)
 
-            mvarPassword = gFunc.Encrypt3Des(Value, clsFunctions.eSoftware.BankingMain)
+            mvarPassword = gFunc.Encrypt3Des(Value, clsFunctions.eSoftware.swCBS)
 
         End Set
     End Property
@@ -910,10 +910,10 @@ Partial Public Class bUsers
             CBSPasswordCheck = GetCBSPasswordType()
             Dim CBSPassword As String = ""
             If CBSPasswordCheck = CBSPasswordTypeEnum.cbs_net Then
-                CBSPassword = gFunc.EncryptUserPassword(Trim(strPassword), Me.AlphaCode.ToUpper(), clsFunctions.eSoftware.BankingMain)
+                CBSPassword = gFunc.EncryptPassword(Trim(strPassword), Me.AlphaCode.ToUpper(), clsFunctions.eSoftware.swCBS)
             ElseIf CBSPasswordCheck = CBSPasswordTypeEnum.cbs_vb Then
-                Dim gFunc1 As New oldFunctions
-                CBSPassword = gFunc1.Encrypt3Des(Trim(strPassword), clsFunctions.eSoftware.BankingMain)
+                Dim gFunc1 As New clsFunctions
+                CBSPassword = gFunc1.Encrypt3Des(Trim(strPassword), clsFunctions.eSoftware.swCBS)
                 gFunc1 = Nothing
             End If
             If Me.Disabled Then
