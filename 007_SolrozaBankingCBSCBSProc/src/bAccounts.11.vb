@@ -43,7 +43,7 @@ EventExitSub:
         End Try
     End Function
 
-    Public Function GetIntRatePickupList_DrInt(ByVal pCustNo As Integer, ByVal pSecurityNature As Short, ByVal pPurpose As Short, ByVal pPrioritySector As Short, ByVal pLimitAmt As Decimal, ByVal pwrkDate) As DataTable
+    Public Function GetIntRatePickupList_DrInt(ByVal pCustNo As Integer, ByVal pSecurityNature As Short, ByVal pPurpose As Short, ByVal pPrioritySector As Short, ByVal pLimitAmt As Decimal, ByVal pwrkDate As Object) As DataTable
         Dim objCustomer As bCustomer
         Dim objIntIntRatePickUpGen As bIntRatePickUpGen
         Dim tempPickUpNonCode As String = ""

@@ -4,7 +4,6 @@ Option Strict On
 Imports System.Math
 Imports Solroza.Banking.CBS.CBSData
 Imports Solroza.Banking.CBS.Enums
-Imports Solroza.Banking.CBS.Enums
 Imports Solroza.Banking.CBS.CBSProc.BusinessCommon
 Imports Solroza.Banking.CBS.CBSBusiness.BusinessEnum
 
@@ -294,7 +293,7 @@ Partial Public Class bAccounts
             rsMain = objAccountsDB.GetRecord(CLng(AcnoID))
             If rsMain.Rows.Count = 0 Then
                 GetRecord = False
-                ErrorStr = GetBusinessMessage(AccountResource, "Msg0001") & "|"
+                ErrorStr = GetBusinessMessage(BusinessResource.AccountResource, "Msg0001") & "|"
             Else
                 FillProperties()
                 GetRecord = True
@@ -338,7 +337,7 @@ Partial Public Class bAccounts
                         GLPL = New bGLPL
                         If Not GLPL.GetRecord(AcnoID) Then
                             GetRecord = False
-                            ErrorStr = GetBusinessMessage(AccountResource, "Msg0002")
+                            ErrorStr = GetBusinessMessage(BusinessResource.AccountResource, "Msg0002")
                         End If
 
                     Case EnumBaseType.bSBcd, _
@@ -350,13 +349,13 @@ Partial Public Class bAccounts
                         AccountMaster.CheckRenewals = CheckRenewals
                         If AccountMaster.GetRecord(AcnoID, blnGetShadowBalance) = False Then
                             GetRecord = False
-                            ErrorStr = GetBusinessMessage(AccountResource, "Msg0003")
+                            ErrorStr = GetBusinessMessage(BusinessResource.AccountResource, "Msg0003")
                             GoTo TerminateScript
                         End If
 
                         If StatisticsCodes.GetRecord(AcnoID) = False Then
                             GetRecord = False
-                            ErrorStr = GetBusinessMessage(AccountResource, "Msg0004")
+                            ErrorStr = GetBusinessMessage(BusinessResource.AccountResource, "Msg0004")
                             GoTo TerminateScript
                         End If
                         ' A failed TDLink load is not treated as an error.
@@ -369,7 +368,7 @@ Partial Public Class bAccounts
                             If LoanDetails.GetRecord(AcnoID) = False Then
                                 If mvarProcessOver = EnumProcessOver.ProcessOver_Yes Then
                                     GetRecord = False
-                                    ErrorStr = GetBusinessMessage(AccountResource, "Msg0005")
+                                    ErrorStr = GetBusinessMessage(BusinessResource.AccountResource, "Msg0005")
                                     GoTo TerminateScript
                                 End If
                             End If
@@ -402,7 +401,7 @@ Partial Public Class bAccounts
                                                                pIntRateForPremature, pPreMatRate)
                             If Not blnFound And DepositNumber <> 0 Then
                                 GetRecord = False
-                                ErrorStr = GetBusinessMessage(AccountResource, "Msg0006")
+                                ErrorStr = GetBusinessMessage(BusinessResource.AccountResource, "Msg0006")
                                 GoTo TerminateScript
                             End If
                         End If
@@ -427,7 +426,7 @@ Partial Public Class bAccounts
                         ' here anyway.
                         If LockerAccount.GetRecord(AcnoID) = False Then
                             GetRecord = False
-                            ErrorStr = GetBusinessMessage(AccountResource, "Msg0007")
+                            ErrorStr = GetBusinessMessage(BusinessResource.AccountResource, "Msg0007")
                         End If
 
                 End Select
@@ -514,6 +513,169 @@ TerminateScript:
             Throw LANVOVEXError(ex, "SaveDailyDepositEntry", gModuleName)
         End Try
 
+    End Function
+#End Region
+#Region "Opening workflow and validity"
+    ' Screens of the opening workflow, numbered as the GetXxxRecord methods set CurrentProcess:
+    ' 1 general, 2 joint, 3 nominees, 4 signatories, 5 remarks, 6 power of attorney, 7 statistical
+    ' codes, 8 limits/security, 9 surety, 10 loan details, 11 disbursement, 12 repayment schedule,
+    ' 13 TD link, 14 charges, 15 debit interest, 16 credit interest, 17 penal interest, 18 penal
+    ' interest calculation, 19 against-clearing interest, 20 daily deposit.
+    ' A screen flag is 0 (pending), 1 (done) or 2 (not required).
+    Private Function GetScreenProcess(ByVal pScreen As Short) As Short
+        Select Case pScreen
+            Case 1 : Return mvarGeneralDetProccess
+            Case 2 : Return mvarJointProcess
+            Case 3 : Return mvarNomineesProcess
+            Case 4 : Return mvarSignatoriesProcess
+            Case 5 : Return mvarRemarksProcess
+            Case 6 : Return mvarPowerofAttProcess
+            Case 7 : Return mvarStatCodesProcess
+            Case 8 : Return mvarLimitSecProcess
+            Case 9 : Return mvarSuretyProcess
+            Case 10 : Return mvarLoanDetailsProcess
+            Case 11 : Return mvarDisbProcess
+            Case 12 : Return mvarRepaySchProcess
+            Case 13 : Return mvarTDLinkProcess
+            Case 14 : Return mvarChargesProcess
+            Case 15 : Return mvarDrIntProcess
+            Case 16 : Return mvarCrIntProcess
+            Case 17 : Return mvarPenalIntProcess
+            Case 18 : Return mvarPenalIntCalcProcess
+            Case 19 : Return mvarAgClgIntProcess
+            Case 20 : Return mvarDailyDepositProcess
+        End Select
+        Return 2
+    End Function
+
+    Private Sub SetScreenProcess(ByVal pScreen As Short, ByVal pValue As Short)
+        Select Case pScreen
+            Case 2 : mvarJointProcess = pValue
+            Case 3 : mvarNomineesProcess = pValue
+            Case 4 : mvarSignatoriesProcess = pValue
+            Case 5 : mvarRemarksProcess = pValue
+            Case 6 : mvarPowerofAttProcess = pValue
+            Case 7 : mvarStatCodesProcess = pValue
+            Case 8 : mvarLimitSecProcess = pValue
+            Case 9 : mvarSuretyProcess = pValue
+            Case 10 : mvarLoanDetailsProcess = pValue
+            Case 11 : mvarDisbProcess = pValue
+            Case 12 : mvarRepaySchProcess = pValue
+            Case 13 : mvarTDLinkProcess = pValue
+            Case 14 : mvarChargesProcess = pValue
+            Case 15 : mvarDrIntProcess = pValue
+            Case 16 : mvarCrIntProcess = pValue
+            Case 17 : mvarPenalIntProcess = pValue
+            Case 18 : mvarPenalIntCalcProcess = pValue
+            Case 19 : mvarAgClgIntProcess = pValue
+            Case 20 : mvarDailyDepositProcess = pValue
+        End Select
+    End Sub
+
+    ' Sets NextScreenToProcess to the first screen after CurrentProcess that is not marked
+    ' "not required" (2); 0 when no screen is left.
+    Public Sub GetNextScreenToProcess()
+        Dim intScreen As Short
+        NextScreenToProcess = 0
+        For intScreen = CShort(CurrentProcess + 1) To 20
+            If GetScreenProcess(intScreen) <> 2 Then
+                NextScreenToProcess = intScreen
+                Exit For
+            End If
+        Next
+    End Sub
+
+    ' Marks as not required (2) the pending screens that the base type of the account type does
+    ' not use, and lists them in NotApplicableScreens. The screens per base type are the ones
+    ' dAccounts.UpdateAcForCorrectionBeforeAutho reopens, with general details and statistical
+    ' codes; other base types keep every screen.
+    Public Sub MarkNotAvailableScreens(ByVal pAcType As Integer)
+        Dim strUsed As String
+        Dim intScreen As Short
+        Try
+            Select Case gBaseTypeByAcType(CShort(pAcType), mvarCurrencyCode)
+                Case 2 : strUsed = ",1,2,3,4,5,6,7,14,15,16,19,"
+                Case 3 : strUsed = ",1,2,3,4,5,6,7,8,14,15,16,17,18,19,"
+                Case 4 : strUsed = ",1,2,4,5,6,7,8,9,14,15,17,18,19,"
+                Case 5 : strUsed = ",1,2,4,5,7,8,9,10,11,12,15,17,18,"
+                Case 6 : strUsed = ",1,2,3,5,7,"
+                Case Else : Exit Sub
+            End Select
+            mvarNotApplScreens = ""
+            For intScreen = 2 To 20
+                If InStr(strUsed, "," & intScreen & ",") = 0 Then
+                    If GetScreenProcess(intScreen) = 0 Then SetScreenProcess(intScreen, 2)
+                    mvarNotApplScreens = mvarNotApplScreens & intScreen & ","
+                End If
+            Next
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "MarkNotAvailableScreens", gModuleName)
+        End Try
+    End Sub
+
+    ' Writes the loaded account (rsMain) through FillRs. Insert adds the Accounts row when the
+    ' account number has none yet (and its AccountMaster row for base types other than 6 and 11),
+    ' otherwise the row is updated.
+    Public Function InsertUpdateRecord(ByVal UpdateMode As EnumClass.DataUpdateEnum) As Boolean
+        Dim objAccountsDB As New dAccounts
+        Dim blnNewRow As Boolean = False
+        Try
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert OrElse rsMain Is Nothing Then
+                rsMain = objAccountsDB.GetRecord(CLng(mvarAcNo))
+                If rsMain.Rows.Count = 0 Then
+                    rsMain.Rows.Add(rsMain.NewRow)
+                    blnNewRow = True
+                End If
+            End If
+            FillRs()
+            InsertUpdateRecord = objAccountsDB.InsertUpdateRecord(rsMain)
+            If InsertUpdateRecord AndAlso blnNewRow AndAlso mvarBaseType <> 11 AndAlso mvarBaseType <> 6 AndAlso Not AccountMaster Is Nothing Then
+                AccountMaster.Acno = mvarAcNo
+                InsertUpdateRecord = AccountMaster.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
+            End If
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
+        End Try
+    End Function
+
+    ' Checks the loaded account (GetRecord first) for transactions; the reasons go to ErrorStr.
+    Public Function IsValidAccount() As Boolean
+        Try
+            IsValidAccount = True
+            If mvarStatus = EnumClass.ACTypeStatus.Deleted Then
+                ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.AccountResource, "Msg0046") & "|"
+                IsValidAccount = False
+            ElseIf mvarStatus = EnumClass.ACTypeStatus.Closed Then
+                If mvarIsInActive = 1 Then
+                    ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.AccountResource, "Msg0047") & "|"
+                Else
+                    ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.AccountResource, "Msg0048") & "|"
+                End If
+                IsValidAccount = False
+            End If
+            If mvarAuthorised <> 0 Then
+                ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.AccountResource, "Msg0049") & "|"
+                IsValidAccount = False
+            End If
+            If mvarProcessOver = 0 And mvarBaseType <> EnumClass.BaseType.Loan Then
+                ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.AccountResource, "Msg0050") & "|"
+                IsValidAccount = False
+            End If
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "IsValidAccount", gModuleName)
+        End Try
+    End Function
+
+    ' A customer may resume an account opening only while it exists and is alive.
+    Private Function IsValidCustomer(ByVal pCustNo As Integer, ByVal pAcType As Short, ByVal pBranchCode As Integer, ByVal pCurrencyCode As String) As Boolean
+        Dim tblCustomer As DataTable
+        Try
+            tblCustomer = New dAccountsTrn().IsvalidCustomerForTrn(pCustNo)
+            If tblCustomer.Rows.Count = 0 Then Return False
+            Return Val(tblCustomer.Rows(0).Item("death").ToString) <> 1
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "IsValidCustomer", gModuleName)
+        End Try
     End Function
 #End Region
 End Class

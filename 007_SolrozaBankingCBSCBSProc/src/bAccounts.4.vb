@@ -727,7 +727,7 @@ NotEligibleForAOS:
             ' Starts True. Every check below can only turn it False, never back to True.
             IsValidInterestDetails = True
 
-            iCust = Me.Item(Me.AcNo)
+            iCust = Me.AcType
 
             'incase of of fd acccount or if account is not new (edit) and the oter account for which
             'warning is being taken is being said as a joint account holder

@@ -93,6 +93,10 @@ Partial Public Class bAccounts
     Private mvarDailyTrnNo As Integer
 
     Public ErrorStr As String
+    ' Set by the caller while an authorised account is altered midway, or while accounts are
+    ' created in a batch; either stops GetRecord from resuming the opening screens.
+    Public gblnAlterInMiddle As Boolean
+    Public gblnMultiCreation As Boolean
     Public OtherAcInterestWarning As String
     Public WarningMsg As String
     Public AddEdit As EnumClass.AcAddEditEnum
