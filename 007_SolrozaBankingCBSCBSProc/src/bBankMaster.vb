@@ -221,7 +221,7 @@ Public Class bBankMaster
 			' RecordChanges must run before FillRs, because it compares the values still in rsMain
 			' with the properties. After FillRs the row already holds the new values and no change
 			' would be logged.
-			If AddEdit = EnumClass.AcAddEditEnum.[Edit] Then
+			If AddEdit = EnumClass.AcAddEditEnum.Modify Then
 				RecordChanges()
 			End If
 			FillRs()
@@ -366,42 +366,42 @@ Public Class bBankMaster
 			
 			If intCode <> Code Then
 				bDataChanged = True
-				objBatchCBS.AddChanges(intTermID, iBatchID, "BankMaster", "Code", CStr(intCode), "Old Code: " & CStr(intCode), CStr(Code), "New Code: " & CStr(Code), Code, 0, objAlttime, LastCorrectionOpr, , , , DBNull.Value, , , Val(CStr(intOprID)))
+				objBatchCBS.AddChanges(intTermID, iBatchID, "BankMaster", "Code", CStr(intCode), "Old Code: " & CStr(intCode), CStr(Code), "New Code: " & CStr(Code), Code, 0, objAlttime, LastCorrectionOpr, 0, 0, 0, DBNull.Value, 0, 0, Val(CStr(intOprID)))
 			End If
 			
 			If strBankName.Trim <> BankName.Trim Then
 				bDataChanged = True
-				objBatchCBS.AddChanges(intTermID, iBatchID, "BankMaster", "BankName", strBankName, "Old BankName : " & strBankName, BankName, "New BankName : " & BankName, Code, 0, objAlttime, LastCorrectionOpr, , , , DBNull.Value, , , Val(CStr(intOprID)))
+				objBatchCBS.AddChanges(intTermID, iBatchID, "BankMaster", "BankName", strBankName, "Old BankName : " & strBankName, BankName, "New BankName : " & BankName, Code, 0, objAlttime, LastCorrectionOpr, 0, 0, 0, DBNull.Value, 0, 0, Val(CStr(intOprID)))
 			End If
 			
 			If strBranchName.Trim <> BranchName.Trim Then
 				bDataChanged = True
-				objBatchCBS.AddChanges(intTermID, iBatchID, "BankMaster", "BranchName", strBranchName, "Old BranchName : " & strBranchName, BranchName, "New BranchName : " & BranchName, Code, 0, objAlttime, LastCorrectionOpr, , , , DBNull.Value, , , Val(CStr(intOprID)))
+				objBatchCBS.AddChanges(intTermID, iBatchID, "BankMaster", "BranchName", strBranchName, "Old BranchName : " & strBranchName, BranchName, "New BranchName : " & BranchName, Code, 0, objAlttime, LastCorrectionOpr, 0, 0, 0, DBNull.Value, 0, 0, Val(CStr(intOprID)))
 			End If
 			
 			If strAddress1.Trim <> Address1.Trim Then
 				bDataChanged = True
-				objBatchCBS.AddChanges(intTermID, iBatchID, "BankMaster", "Address1", strAddress1, "Old Address1 : " & strAddress1, Address1, "New Address1 : " & Address1, Code, 0, objAlttime, LastCorrectionOpr, , , , DBNull.Value, , , Val(CStr(intOprID)))
+				objBatchCBS.AddChanges(intTermID, iBatchID, "BankMaster", "Address1", strAddress1, "Old Address1 : " & strAddress1, Address1, "New Address1 : " & Address1, Code, 0, objAlttime, LastCorrectionOpr, 0, 0, 0, DBNull.Value, 0, 0, Val(CStr(intOprID)))
 			End If
 			
 			If strAddress2.Trim <> Address2.Trim Then
                 bDataChanged = True
-				objBatchCBS.AddChanges(intTermID, iBatchID, "BankMaster", "Address2", strAddress2, "Old Address2 : " & strAddress2, Address2, "New Address2 : " & Address2, Code, 0, objAlttime, LastCorrectionOpr, , , , DBNull.Value, , , Val(CStr(intOprID)))
+				objBatchCBS.AddChanges(intTermID, iBatchID, "BankMaster", "Address2", strAddress2, "Old Address2 : " & strAddress2, Address2, "New Address2 : " & Address2, Code, 0, objAlttime, LastCorrectionOpr, 0, 0, 0, DBNull.Value, 0, 0, Val(CStr(intOprID)))
 			End If
 			
 			If strAddress3.Trim <> Address3.Trim Then
 				bDataChanged = True
-				objBatchCBS.AddChanges(intTermID, iBatchID, "BankMaster", "Address3", strAddress3, "Old Address3 : " & strAddress3, Address3, "New Address3 : " & Address3, Code, 0, objAlttime, LastCorrectionOpr, , , , DBNull.Value, , , Val(CStr(intOprID)))
+				objBatchCBS.AddChanges(intTermID, iBatchID, "BankMaster", "Address3", strAddress3, "Old Address3 : " & strAddress3, Address3, "New Address3 : " & Address3, Code, 0, objAlttime, LastCorrectionOpr, 0, 0, 0, DBNull.Value, 0, 0, Val(CStr(intOprID)))
 			End If
 			
 			If strCity <> City Then
 				bDataChanged = True
-				objBatchCBS.AddChanges(intTermID, iBatchID, "BankMaster", "City", strCity, "Old City : " & strCity, City, "New City : " & City, Code, 0, objAlttime, LastCorrectionOpr, , , , DBNull.Value, , , Val(CStr(intOprID)))
+				objBatchCBS.AddChanges(intTermID, iBatchID, "BankMaster", "City", strCity, "Old City : " & strCity, City, "New City : " & City, Code, 0, objAlttime, LastCorrectionOpr, 0, 0, 0, DBNull.Value, 0, 0, Val(CStr(intOprID)))
 			End If
 			
 			If strPin.Trim <> Pin.Trim Then
 				bDataChanged = True
-				objBatchCBS.AddChanges(intTermID, iBatchID, "BankMaster", "Pin", strPin, "Old Pin : " & strPin, Pin, "New Pin : " & Pin, Code, 0, objAlttime, LastCorrectionOpr, , , , DBNull.Value, , , Val(CStr(intOprID)))
+				objBatchCBS.AddChanges(intTermID, iBatchID, "BankMaster", "Pin", strPin, "Old Pin : " & strPin, Pin, "New Pin : " & Pin, Code, 0, objAlttime, LastCorrectionOpr, 0, 0, 0, DBNull.Value, 0, 0, Val(CStr(intOprID)))
 			End If
 			
 			

@@ -1347,7 +1347,7 @@ UpdateBranchLastChqNo:
             objChgCalc = New bChargeCalc
             lngVType = Val(Strings.Mid(dblAcNo, 1, 4))
             vWorkingDate = FetchWorkingDate(0)
-            getChequeBookIssueChgs = objChgCalc.GetRunTimeChgForPatternSubPattern((dblAcNo), ChargesEnum.enuChequeBookIssue, strPatNo, strSubPatNo, dblLPLAc, lgTotalLeafs, pPages, 0, False, False, 0, pOutServiceTax, pOutServTaxInfo, pOutServiceTaxVouchInfo, 0, False, pNoofBook, 0)
+            getChequeBookIssueChgs = objChgCalc.GetRunTimeChgForPatternSubPattern((dblAcNo), EnumCharges.ChargesEnum.enuChequeBookIssue, strPatNo, strSubPatNo, dblLPLAc, lgTotalLeafs, pPages, 0, False, False, 0, pOutServiceTax, pOutServTaxInfo, pOutServiceTaxVouchInfo, 0, False, pNoofBook, 0)
             errorMsg = objChgCalc.ErrorStr
             Exit Function
         Catch ex As Exception
@@ -1369,7 +1369,7 @@ UpdateBranchLastChqNo:
             objChgCalc = New bChargeCalc
             lngVType = Val(Strings.Mid(dblAcNo, 1, 4))
             vWorkingDate = FetchWorkingDate(0)
-            getChequeBookPostageChgs = objChgCalc.GetRunTimeChgForPatternSubPattern((dblAcNo), ChargesEnum.enuChqBookPostage, strPatNo, strSubPatNo, dblLPLAc, lgTotalLeafs, pPages, 0, False, False, 0, pOutServiceTax, pOutServTaxInfo, pOutServiceTaxVouchInfo, 0, False, pNoofBook, 0)
+            getChequeBookPostageChgs = objChgCalc.GetRunTimeChgForPatternSubPattern((dblAcNo), EnumCharges.ChargesEnum.enuChqBookPostage, strPatNo, strSubPatNo, dblLPLAc, lgTotalLeafs, pPages, 0, False, False, 0, pOutServiceTax, pOutServTaxInfo, pOutServiceTaxVouchInfo, 0, False, pNoofBook, 0)
             Exit Function
         Catch ex As Exception
             Throw LANVOVEXError(ex, "getChequeBookPostageChgs", gModuleName)
@@ -1430,7 +1430,7 @@ UpdateBranchLastChqNo:
             GenerateChargesVouchers = False
             vWorkingDate = FetchWorkingDate(lgBranchId)
             objChgCalc = New bChargeCalc
-            lngPlAc = objChgCalc.GetPlAcNoForChg(ChargesEnum.enuChequeBookIssue, dblAcNo, 0)
+            lngPlAc = objChgCalc.GetPlAcNoForChg(EnumCharges.ChargesEnum.enuChequeBookIssue, dblAcNo, 0)
             ' Nothing is posted and False is returned when the charge is not positive or no P&L
             ' account is set for cheque book issue charges on this account.
             If crChgAmt > 0 And lngPlAc > 0 Then
@@ -1447,7 +1447,7 @@ UpdateBranchLastChqNo:
                         ' pSuper goes in as the pending charge's operator and lgOpr as its
                         ' supervisor. Both the amount and the pending amount receive the same
                         ' shortfall.
-                        MarkPendingChgForChqBkChg(lgBranchId, dblAcNo, vWorkingDate, lngPlAc, crChgAmt - crChgAmtAvailable, ChargesEnum.enuChequeBookIssue, vWorkingDate, lgTerminalNo, (crChgAmt - crChgAmtAvailable), pSuper, lgOpr, pRefNo, strAcMsg)
+                        MarkPendingChgForChqBkChg(lgBranchId, dblAcNo, vWorkingDate, lngPlAc, crChgAmt - crChgAmtAvailable, EnumCharges.ChargesEnum.enuChequeBookIssue, vWorkingDate, lgTerminalNo, (crChgAmt - crChgAmtAvailable), pSuper, lgOpr, pRefNo, strAcMsg)
                         crChgAmt = crChgAmtAvailable
                     End If
                 End If
@@ -1593,7 +1593,7 @@ UpdateBranchLastChqNo:
     ''' Records the unpaid part as a pending charge, then calls MarkDelStatusForPendingCharges for
     ''' pRefNo on this branch and date. The pending message is appended to strAcMsg.
     ''' </summary>
-    Private Function MarkPendingChgForChqBkChg(ByVal pBranchId As Integer, ByVal pAcno As Double, ByVal pTrnDate As Object, ByVal pPLAc As Double, ByVal pChgAmt As Decimal, ByVal pChargesNo As ChargesEnum, ByVal pChgDate As Object, ByVal pEntryNode As Integer, ByVal pPendingAmt As Decimal, ByVal pOpr As Integer, ByVal pSpr As Integer, ByVal pRefNo As Integer, ByRef strAcMsg As String) As Boolean
+    Private Function MarkPendingChgForChqBkChg(ByVal pBranchId As Integer, ByVal pAcno As Double, ByVal pTrnDate As Object, ByVal pPLAc As Double, ByVal pChgAmt As Decimal, ByVal pChargesNo As EnumCharges.ChargesEnum, ByVal pChgDate As Object, ByVal pEntryNode As Integer, ByVal pPendingAmt As Decimal, ByVal pOpr As Integer, ByVal pSpr As Integer, ByVal pRefNo As Integer, ByRef strAcMsg As String) As Boolean
         ''Stores The Pending Chgs for A/c , Can be Called from Chg,Chq,Fund And Security Trn Interaces.
         Dim objPending As bPendingCharges
         Dim objServiceTaxApplyLog As dSTaxApplyLog
@@ -1626,7 +1626,7 @@ UpdateBranchLastChqNo:
     ''' A percentage returns the amount left after the waiver: 200 at 25% gives 150. A flat amount
     ''' replaces that result. With no waiver record, or neither value set, the result is 0.
     ''' </summary>
-    Private Function getWaivedCharges(ByVal dblAcNo As Double, ByVal vTrnDate As Object, ByVal iChgType As ChargesEnum, ByVal crCalcAmount As Decimal) As Decimal
+    Private Function getWaivedCharges(ByVal dblAcNo As Double, ByVal vTrnDate As Object, ByVal iChgType As EnumCharges.ChargesEnum, ByVal crCalcAmount As Decimal) As Decimal
         Dim objChgWaiver As bChargesWaiver
         Try
             objChgWaiver = New bChargesWaiver
@@ -2217,12 +2217,12 @@ UpdateBranchLastChqNo:
             GeneratePostageChargesVouchers = False
             vWorkingDate = FetchWorkingDate(lgBranchId)
             objChgCalc = New bChargeCalc
-            lngPlAc = objChgCalc.GetPlAcNoForChg(ChargesEnum.enuChqbkPostcharge, dblAcNo, 0)
+            lngPlAc = objChgCalc.GetPlAcNoForChg(EnumCharges.ChargesEnum.enuChqbkPostcharge, dblAcNo, 0)
             If crChgAmt > 0 And lngPlAc > 0 Then
                 ''Check The Balance to Provision for the Charges 
                 If Not IsBalAvailableForChg(dblAcNo, crChgAmt, vWorkingDate, lgOpr) Then
                     If Not BalanceAvailForChqBkChg(dblAcNo, strAcMsg, crChgAmt, crChgAmtAvailable) Then
-                        MarkPendingChgForChqBkChg(lgBranchId, dblAcNo, vWorkingDate, lngPlAc, crChgAmt - crChgAmtAvailable, ChargesEnum.enuChqbkPostcharge, vWorkingDate, lgTerminalNo, (crChgAmt - crChgAmtAvailable), pSuper, lgOpr, pRefNo, strAcMsg)
+                        MarkPendingChgForChqBkChg(lgBranchId, dblAcNo, vWorkingDate, lngPlAc, crChgAmt - crChgAmtAvailable, EnumCharges.ChargesEnum.enuChqbkPostcharge, vWorkingDate, lgTerminalNo, (crChgAmt - crChgAmtAvailable), pSuper, lgOpr, pRefNo, strAcMsg)
                         crChgAmt = crChgAmtAvailable
                     End If
                 End If

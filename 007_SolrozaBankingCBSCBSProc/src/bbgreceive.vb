@@ -500,7 +500,7 @@ Public Class bbgreceive
 			
 			Dim blnReturn As Boolean
 			
-			blnReturn = objBG.InsertUpdateRecord(UpdateMode, rsMain)
+			blnReturn = objBG.InsertUpdateRecord(rsMain)
 			If blnReturn = True Then
 				Call fillproperties()
 			End If
