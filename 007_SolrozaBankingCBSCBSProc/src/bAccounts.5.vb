@@ -485,7 +485,7 @@ Partial Public Class bAccounts
 
     Public Function GetOnlyName(ByVal pAccountNumber As Double) As String
         Try
-            Dim strReturnString As String = get_gAccountName(pAccountNumber)
+            Dim strReturnString As String = gAccountName(pAccountNumber)
             Return strReturnString
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetOnlyName", gModuleName)

@@ -467,4 +467,15 @@ Public Class bBranchHOAccounts
 			Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
 		End Try
 	End Sub
+
+	' 1 when the account exists and is open for transactions, else 0.
+	Private Function IsValidAcCode(ByVal pAcNo As Double) As Short
+		Dim objAccount As New bAccounts
+		Try
+			If objAccount.GetRecord(pAcNo, Nothing, 0, 0, False, False) AndAlso objAccount.IsValidAccount Then Return 1
+			Return 0
+		Catch ex As Exception
+			Throw LANVOVEXError(ex, "IsValidAcCode", gModuleName)
+		End Try
+	End Function
 End Class

@@ -1534,7 +1534,7 @@ UpdateBranchLastChqNo:
                 .EntryTime = Now
                 .ScrollID = 1
                 .TrnProcessType = 5
-                .BranchCode = get_gBranchCode(pAcno)
+                .BranchCode = gBranchCode(pAcno)
                 .CurrencyCode = gAcCurrency(pAcno)
                 IsBalAvailableForChg = .IsPassing(0, pOpr, "")
             End With
