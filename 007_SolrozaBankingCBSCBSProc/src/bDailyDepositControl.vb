@@ -694,7 +694,7 @@ Public Class bDailyDepositControl
             Dim presentDate As Date
             ' History entries are dated with the bank's working date from FetchWorkingDate, not
             ' the system clock.
-            presentDate = FetchWorkingDate()
+            presentDate = FetchWorkingDate(9999)
 
             With rsMain
                 ' The row value is compared to the property without converting DBNull to 0 first,

@@ -2537,7 +2537,7 @@ Public Class bDailyDepositTransaction
 			End If
 			Return lcurAmount
 		Catch ex As Exception
-			Throw LANVOVEXError(ex, "GetCommissionForKUCB")
+			Throw LANVOVEXError(ex, "GetCommissionForKUCB", g_modName)
 		Finally
 			dtStartCalcDate = Nothing
 			dtEndCalcDate = Nothing

@@ -121,12 +121,12 @@ Partial Public Class bDailyTransactions
                 ' A missing series stops validation at once.
                 If .InstrumentAlpha = "" Then
                     Me.ErrorStr = Me.ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0172") & "|"
-                    Me.IsValidDraftPayment = False
+                    IsValidDraftPayment = False
                     Exit Function
                 End If
                 If .InstrumentNumber = 0 Then
                     Me.ErrorStr = Me.ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0173") & "|"
-                    Me.IsValidDraftPayment = False
+                    IsValidDraftPayment = False
                 End If
                 ' A schedule is required unless the bank is AnGramin or the parameters allow few
                 ' details.
@@ -155,12 +155,12 @@ Partial Public Class bDailyTransactions
                     ' rejected as stale.
                     If CDate(.AdviceDate) < DateAdd(DateInterval.Month, -byMonths, CDate(Me.mvarTrnDate)).AddDays(1) Then
                         Me.ErrorStr = Me.ErrorStr & String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0175"), byMonths) & "|"
-                        Me.IsValidDraftPayment = False
+                        IsValidDraftPayment = False
                         Exit Function
                     End If
                 Else
                     Me.ErrorStr = Me.ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0176") & "|"
-                    Me.IsValidDraftPayment = False
+                    IsValidDraftPayment = False
                     Exit Function
                 End If
 
@@ -169,7 +169,7 @@ Partial Public Class bDailyTransactions
                 If Me.CrDr = TransactionNatureEnum.Credit Then
                     If blnRemitParam AndAlso Me.mvarAmount > objRemitParam.MaxAmountCashWithdraw Then
                         Me.ErrorStr = Me.ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0177") & "|"
-                        Me.IsValidDraftPayment = False
+                        IsValidDraftPayment = False
                         Exit Function
                     End If
                 End If
@@ -177,7 +177,7 @@ Partial Public Class bDailyTransactions
                 ' branch is refused unless the parameters allow it.
                 If .IsForConstituentBank = 0 And .RemBranchCode = Me.mvarBranchCode And objRemitParam.AllowIssueSameBranch = 0 Then 'IsForConstituentBank - Otherbank '1 - yes '0 - no
                     Me.ErrorStr = Me.ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0178") & "|"
-                    Me.IsValidDraftPayment = False
+                    IsValidDraftPayment = False
                     Exit Function
                 End If
                 If .IsForConstituentBank = 0 Then
@@ -185,7 +185,7 @@ Partial Public Class bDailyTransactions
                     If Not Me.IsRemitBrExists(.RemBranchCode) Then
                         blnStockAvail = False
                         Me.ErrorStr = Me.ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0179") & "|"
-                        Me.IsValidDraftPayment = False
+                        IsValidDraftPayment = False
                         Exit Function
                     End If
                 End If
@@ -207,7 +207,7 @@ Partial Public Class bDailyTransactions
 
                     If Not objDraftStock.CheckDDSTock(1, True, remBankBranch, .InstrumentAlpha, .InstrumentNumber, Nothing) Then
                         Me.ErrorStr = Me.ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0180") & "|"
-                        Me.IsValidDraftPayment = False
+                        IsValidDraftPayment = False
                         Exit Function
                     End If
 
@@ -216,7 +216,7 @@ Partial Public Class bDailyTransactions
                     If .IsForConstituentBank = 0 And blnRemitBranchInCoreBank Or .IsForConstituentBank = 1 Then
                         If Not objDraftStock.CheckDDSTock(1, False, remBankBranch, .InstrumentAlpha, .InstrumentNumber, Nothing) Then
                             Me.ErrorStr = Me.ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0181") & "|"
-                            Me.IsValidDraftPayment = False
+                            IsValidDraftPayment = False
                             Exit Function
                         End If
 
@@ -237,7 +237,7 @@ Partial Public Class bDailyTransactions
                             If .IsForConstituentBank = 0 And Me.blnRemitBranchInCoreBank _
                             Or (.IsForConstituentBank = 1 And Not _BankNature = BankNatureEnum.Urban) Then
                                 Me.ErrorStr = Me.ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0182") & "|"
-                                Me.IsValidDraftPayment = False
+                                IsValidDraftPayment = False
                                 Exit Function
                             End If
                         Else
@@ -247,7 +247,7 @@ Partial Public Class bDailyTransactions
                             If (.IsForConstituentBank = 0 And Me.BranchCode <> objTrnRemitDetailsOld.RemBranchCode) Or _
                                (.IsForConstituentBank = 1 And .RemBranchCode <> objTrnRemitDetailsOld.RemBranchCode) Then
                                 Me.ErrorStr = Me.ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0183") & "|"
-                                Me.IsValidDraftPayment = False
+                                IsValidDraftPayment = False
                                 Exit Function
                             End If
                         End If
@@ -262,7 +262,7 @@ Partial Public Class bDailyTransactions
                         If objDrPaid.BranchCode <> Me.mvarBranchCode Then
                             Me.ErrorStr = Me.ErrorStr & String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0185"), objDrPaid.BranchCode) & "|"
                         End If
-                        Me.IsValidDraftPayment = False
+                        IsValidDraftPayment = False
                         Exit Function
                     ElseIf Me.TrnProcessType = TransProcessEnum.AuthorisationMode AndAlso Me.CheckDDPaidInAuthorisedLst(.RemBranchCode, .InstrumentAlpha, .InstrumentNumber) Then
                         Me.ErrorStr = Me.ErrorStr & String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0186"), objDrPaid.BranchCode) & "|"
@@ -278,13 +278,13 @@ Partial Public Class bDailyTransactions
                     Or objDLost.DBOperationType = RemitTransOperationType.Payment_DD_Reissue _
                     Or objDLost.DBOperationType = RemitTransOperationType.Cancel_DD_Reissue Then
                         Me.ErrorStr = Me.ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0153") & "|"
-                        Me.IsValidDraftPayment = False
+                        IsValidDraftPayment = False
                         Exit Function
                     ElseIf objDLost.DBOperationType = RemitTransOperationType.Issue_DD_Substitute _
                     Or objDLost.DBOperationType = RemitTransOperationType.Payment_DD_Substitute _
                     Or objDLost.DBOperationType = RemitTransOperationType.Cancel_DD_Substitute Then
                         Me.ErrorStr = Me.ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0154") & "|"
-                        Me.IsValidDraftPayment = False
+                        IsValidDraftPayment = False
                         Exit Function
                     End If
                 End If
@@ -297,7 +297,7 @@ Partial Public Class bDailyTransactions
                         Else
                             Me.ErrorStr = Me.ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0188") & "|"
                         End If
-                        Me.IsValidDraftPayment = False
+                        IsValidDraftPayment = False
                         Exit Function
                     End If
                 End If

@@ -104,7 +104,7 @@ Partial Public Class bDailyTransactions
 
             Dim vWorkingDate As Object
             objDailyTrn = New dDailytransactions
-            vWorkingDate = FetchWorkingDate()
+            vWorkingDate = FetchWorkingDate(9999)
             ' CDate throws if the working date cannot be converted, and the error is rethrown
             ' through LANVOVEXError.
             If objDailyTrn.Transfer2MonthlyTable(CDate(vWorkingDate)) = True Then
@@ -304,7 +304,7 @@ Partial Public Class bDailyTransactions
 
 
             If CType(mvarVoucherType, Integer) = 156 And _
-                (TrnProcessType = TransProcessEnum.tpProvision And OffLineInd <> OffLineIndEnum.oimOffLineNStatus Or PostOffLine = True) Then
+                (TrnProcessType = TransProcessEnum.tpProvision And mvarOffLineInd <> OffLineIndEnum.oimOffLineNStatus Or PostOffLine = True) Then
                 objDailyTransaction = New dDailytransactions
                 ' AcNo is saved before the two voucher generation calls and restored after the
                 ' update. Whatever those calls leave in AcNo does not carry into the rest of the

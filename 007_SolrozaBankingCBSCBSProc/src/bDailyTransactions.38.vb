@@ -82,7 +82,7 @@ Partial Public Class bDailyTransactions
     ''' row, no operating branch or the same branch returns False without a message, so False alone
     ''' does not mean an error.
     ''' </summary>
-    Private Function isGLPLInterBranchAc(ByVal pTrnBrCode As Integer, ByVal pAcno As Double, ByRef pOutOperatingBrCode As Integer) As Boolean
+    Private Function isGLPLInterBranchAc(ByVal pTrnBrCode As Integer, ByVal pAcno As Double, Optional ByRef pOutOperatingBrCode As Integer = 0) As Boolean
         Dim lngResult As Boolean = False
         Dim objGLPL As dGLPL
         Dim rsInfo As DataTable
@@ -124,7 +124,7 @@ Partial Public Class bDailyTransactions
     ''' branch is valid. Only an account run by another branch is checked. Inter-branch use must
     ''' then be allowed both on the account and for the login user.
     ''' </summary>
-    Private Function isValidGLPLAcForTrans(ByVal pTrnBrCode As Integer, ByVal pAcno As Double, ByRef pOutOperatingBrCode As Integer) As Boolean
+    Private Function isValidGLPLAcForTrans(ByVal pTrnBrCode As Integer, ByVal pAcno As Double, Optional ByRef pOutOperatingBrCode As Integer = 0) As Boolean
         Dim objGLPL As New bGLPL()
 
         Try

@@ -153,7 +153,7 @@ Partial Public Class uDailyTransactions
 
             With Accounts
                 ' Base types not listed leave every balance unchanged and return True.
-                Select Case .BaseType
+                Select Case CType(.BaseType, BaseTypeEnum)
                     Case BaseTypeEnum.GLPL
                         Select Case CrDr
                             Case TransactionNatureEnum.Cash, TransactionNatureEnum.Local, TransactionNatureEnum.Credit
@@ -223,7 +223,7 @@ Partial Public Class uDailyTransactions
             UpdateAccountsInsertModeUnAuthorised = True
 
             With Accounts
-                Select Case .BaseType
+                Select Case CType(.BaseType, BaseTypeEnum)
                     Case BaseTypeEnum.SecuredAdvances, BaseTypeEnum.StaffLoans, BaseTypeEnum.Deposits, BaseTypeEnum.LoansAndAdvances
                         Select Case CrDr
                             Case TransactionNatureEnum.Cash, TransactionNatureEnum.Local, TransactionNatureEnum.Credit
@@ -278,7 +278,7 @@ Partial Public Class uDailyTransactions
             Else
                 UpdateAccountsUpdateMode = True
                 With Accounts
-                    Select Case .BaseType
+                    Select Case CType(.BaseType, BaseTypeEnum)
                         Case BaseTypeEnum.SecuredAdvances, BaseTypeEnum.StaffLoans, BaseTypeEnum.Deposits, BaseTypeEnum.LoansAndAdvances
                             ' Shadow figures are adjusted only for unauthorised, online updation.
                             ' Authorised vouchers already sit in the clear balance.
@@ -354,7 +354,7 @@ Partial Public Class uDailyTransactions
             UpdateAccountsUpdateModeDelete = True
 
             With Accounts
-                Select Case .BaseType
+                Select Case CType(.BaseType, BaseTypeEnum)
                     Case BaseTypeEnum.GLPL
                         Select Case CrDr
                             Case TransactionNatureEnum.Cash, TransactionNatureEnum.Local, TransactionNatureEnum.Credit
@@ -393,7 +393,7 @@ Partial Public Class uDailyTransactions
 
             UpdateAccountsUpdateModeAutho = True
             With Accounts
-                Select Case .BaseType
+                Select Case CType(.BaseType, BaseTypeEnum)
 
                     Case BaseTypeEnum.GLPL
                         Select Case CrDr
@@ -447,7 +447,7 @@ Partial Public Class uDailyTransactions
         Try
             UpdateAccountsUpdateModeReject = True
             With Accounts
-                Select Case .BaseType
+                Select Case CType(.BaseType, BaseTypeEnum)
 
                     Case BaseTypeEnum.SecuredAdvances, BaseTypeEnum.StaffLoans, BaseTypeEnum.Deposits, BaseTypeEnum.LoansAndAdvances
                     Case BaseTypeEnum.Cash 'if voucher not authorized, updating deposit master.
@@ -455,7 +455,7 @@ Partial Public Class uDailyTransactions
                             Case TransactionNatureEnum.Cash, TransactionNatureEnum.Local, TransactionNatureEnum.Credit
                                 Select Case VoucherType
                                     Case VoucherTypesEnum.RecoveryLoans, VoucherTypesEnum.RecoverLoans
-                                        .DepositMaster.Status = DepositMastStatusEnum.Rejected
+                                        .DepositMaster.Status = CShort(DepositMastStatusEnum.Rejected)
                                         UpdateAccountsUpdateModeReject = .DepositMaster.InsertUpdateRecord(DataUpdateEnum.Update)
                                         If UpdateAccountsUpdateModeReject = False Then
                                             Err.Raise(vbObjectError, _

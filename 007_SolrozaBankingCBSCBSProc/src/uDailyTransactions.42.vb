@@ -12,8 +12,6 @@ Imports Solroza.Banking.CBS.CBSData.dDepositMaster
 Partial Public Class uDailyTransactions
     Inherits BusinessCommon
 
-    Public Delegate Sub DeleteTransactionEventHandler(ByRef strMsg As String)
-    Public Delegate Sub NotifyEventMsgEventHandler(ByRef strEventMsg As String)
 
 
     ''' <summary>

@@ -3,6 +3,14 @@ Option Explicit On
 Imports Solroza.Banking.CBS.Enums.EnumClass
 Public Class dTrnPassingInd
     Inherits DataCommon
+    Implements IDisposable
+
+    ''' <summary>
+    ''' Callers hold this object in a Using block; leaving the block closes the connection.
+    ''' </summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        cnClose()
+    End Sub
 
     Protected Const gModuleName As String = "Solroza.Banking.CBS.CBSData.dTrnPassBook"
     Protected Const TableName As String = "TrnPassingInd"
