@@ -238,9 +238,9 @@ Partial Public Class BusinessCommon
 
     Public Sub ADDChangeHistory(ByVal pBranchCode As Integer, ByVal pTableName As String, ByVal pFieldName As String, _
                          ByVal pNewValue As String, ByVal pNewDesc As String, ByVal pAcNo As Double, _
-                         ByVal pDepNo As Int16, ByVal pOperator As Integer, ByVal pSupervisor As Integer, _
-                         ByVal pAuthorised As Int16, ByVal pNode As Int16, ByVal pFirstCode As Double, _
-                         ByVal pSecondCode As Double, Optional ByVal pEffDate As Object = Nothing, _
+                         Optional ByVal pDepNo As Int16 = 0, Optional ByVal pOperator As Integer = 0, Optional ByVal pSupervisor As Integer = 0, _
+                         Optional ByVal pAuthorised As Int16 = 0, Optional ByVal pNode As Int16 = 0, Optional ByVal pFirstCode As Double = 0, _
+                         Optional ByVal pSecondCode As Double = 0, Optional ByVal pEffDate As Object = Nothing, _
                          Optional ByVal pAuthoNode As Object = Nothing, _
                          Optional ByVal iCorrectionBatchID As Integer = 0)
         Dim oChangeHistory As bChangeHistory

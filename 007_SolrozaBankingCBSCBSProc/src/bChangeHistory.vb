@@ -451,15 +451,15 @@ Partial Public Class bChangeHistory
                                 ByVal pNewValue As String, _
                                 ByVal pNewDesc As String, _
                                 ByVal pAcNo As Double, _
-                                ByVal pDepNo As Short, _
-                                ByVal pCorrDate As Object, _
-                                ByVal pOperator As Integer, _
-                                ByVal pSupervisor As Integer, _
-                                ByVal pAuthorised As Short, _
-                                ByVal pNode As Short, _
-                                ByVal pEffDate As Object, _
-                                ByVal pFirstCode As Double, _
-                                ByVal pSecondCode As Double, _
+                                Optional ByVal pDepNo As Short = 0, _
+                                Optional ByVal pCorrDate As Object = Nothing, _
+                                Optional ByVal pOperator As Integer = 0, _
+                                Optional ByVal pSupervisor As Integer = 0, _
+                                Optional ByVal pAuthorised As Short = 0, _
+                                Optional ByVal pNode As Short = 0, _
+                                Optional ByVal pEffDate As Object = Nothing, _
+                                Optional ByVal pFirstCode As Double = 0, _
+                                Optional ByVal pSecondCode As Double = 0, _
                                 Optional ByVal AccountProcessId As Object = Nothing, _
                                 Optional ByVal pAuthoNode As Object = Nothing) As Boolean
 
