@@ -10,6 +10,7 @@ Imports DEConstants = Solroza.Banking.CBS.Enums.EnumClass
 Public Class dChangeHistory
 
     Inherits DataCommon
+    Implements IDisposable
 
     ''' <summary>
     ''' TableName names the DataTable returned by most queries and is the table read by
@@ -21,6 +22,13 @@ Public Class dChangeHistory
 #Region "Class Public Methods"
     Public Sub New()
         MyBase.New()
+    End Sub
+
+    ''' <summary>
+    ''' Callers hold this object in a Using block; leaving the block closes the connection.
+    ''' </summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        cnClose()
     End Sub
 
     ''' <summary>
