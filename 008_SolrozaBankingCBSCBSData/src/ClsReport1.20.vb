@@ -106,7 +106,7 @@ Partial Public Class ClsReport1
     Private Function GetAccountStatisticsBalanceNew(ByVal AccountNumber As Double, ByVal mStartDate As Date, ByRef mEndDate As Date, ByRef mAmtMin As Decimal, ByRef mAmtMax As Decimal, ByVal mWorkingDate As Date, ByVal mBranchCode As Integer, ByVal pOpenBal As Decimal, ByRef pAvgBal As Decimal, ByRef pCrBalCnt As Integer, ByRef pDrBalCnt As Integer) As Boolean
         Dim strSql As String = ""
         Dim clsDBal As dBalances
-        Dim clsGBal As Gbalances
+        Dim clsGBal As dBalances
         Dim Dt1 As New DataTable
         Dim vState As Boolean
         Dim vTable As String

@@ -178,4 +178,42 @@ ExitNow:
 
     End Function
 
+    ''' <summary>
+    ''' Appends the settings of one current (iType 3), advance (4) or loan (5) account type to rs,
+    ''' one report line per StringToRs call, in the layout of getSaving: the framed title, then the
+    ''' main and the interest / charges accounts. Returns True or throws.
+    ''' </summary>
+    Private Function GetCurrentAcType(ByVal RsCur As DataRow, ByRef rs As DataTable, ByVal iType As Integer) As Boolean
+        Dim sRow As String
+        Try
+            sRow = "Alpha Code : " & RsCur("AlphaCode") & GetSpace(10 - FindLen(RsCur("AlphaCode") & "")) & " Description : " & RsCur("AccountName") & ""
+            StringToRs(rs, Replace(GetSpace(FindLen(sRow)), " ", "-"))
+            StringToRs(rs, sRow)
+            StringToRs(rs, Replace(GetSpace(FindLen(sRow)), " ", "-"))
+            StringToRs(rs, "")
+
+            sRow = IIf(iType = 3, "Current", IIf(iType = 4, "Advance", "Loan")) & " : Main / Period"
+            StringToRs(rs, sRow)
+            StringToRs(rs, Replace(GetSpace(FindLen(sRow)), " ", "-"))
+            StringToRs(rs, "Contra GL A/c No : " & Left(RsCur("ContraGLAccount") & GetSpace(15), 15) & GetSpace(5) & _
+                           "A/c Type Total Updation GL A/c No : " & Left(RsCur("GLAccountNumber") & GetSpace(15), 15))
+            StringToRs(rs, "A/c Type / Scheme Starting Date : " & Left(RsCur("StartingFromDate") & GetSpace(10), 10) & GetSpace(5) & _
+                           "Ending Date : " & Left(RsCur("EndingDate") & GetSpace(10), 10))
+            StringToRs(rs, "No Of Joint Names : " & Right(GetSpace(5) & RsCur("NoOfJointNames"), 5))
+            StringToRs(rs, "")
+
+            sRow = "Interest / Charges Accounts"
+            StringToRs(rs, sRow)
+            StringToRs(rs, Replace(GetSpace(FindLen(sRow)), " ", "-"))
+            StringToRs(rs, "Interest Paid PL A/c No : " & Left(RsCur("InterestPaidAccount") & GetSpace(15), 15) & GetSpace(5) & _
+                           "Interest Received PL A/c No : " & Left(RsCur("InterestReceivedAccount") & GetSpace(15), 15))
+            StringToRs(rs, "Penal Interest Received PL A/c No : " & Left(RsCur("PenalInterestAccount") & GetSpace(15), 15) & GetSpace(5) & _
+                           "Charges Received PL A/c No : " & Left(RsCur("ChargeReceivedAccount") & GetSpace(15), 15))
+            StringToRs(rs, "")
+            GetCurrentAcType = True
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "GetCurrentAcType", g_modName, True)
+        End Try
+    End Function
+
 End Class

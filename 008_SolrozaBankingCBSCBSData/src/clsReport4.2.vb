@@ -41,6 +41,77 @@ Partial Public Class clsReport4
     End Function
 
     ''' <summary>
+    ''' Locker rent received register: the rent receipts (TrnLocker) dated varStDate to varEnDate
+    ''' for the locker type, locker number, account and amount ranges, at branches mFBrCode to
+    ''' mTBrcode (mBranchCode when no branch range is given), in layout 180. Returns Nothing with
+    ''' blndata False when the layout can't be loaded or nothing matches. The other options of
+    ''' GetLockerRegister add no filter here.
+    ''' </summary>
+    Private Function GetLockerRentRecRegister(ByRef blndata As Boolean, ByVal intLockerRegType As Short, ByVal strStLockerType As String, _
+                                      ByVal strEnLockerType As String, ByVal lngStLockerNo As Integer, ByVal lngEnLockerNo As Integer, _
+                                      ByVal dblStAcNo As Double, ByVal dblEnAcNo As Double, ByVal curStAmt As Decimal, ByVal curEnAmt As Decimal, ByVal varStDate As Object, ByVal varEnDate As Object, _
+                                      ByVal mWorkingDate As Object, ByVal mBranchCode As Integer, ByVal UserId As String, ByVal TerminalId As Integer, _
+                                      ByVal intStatus As Short, ByVal mFBrCode As Short, ByVal mTBrcode As Short, _
+                                      ByVal markUnMark As Short, ByVal monthsDiff As Integer, ByVal crtOrder As Short, _
+                                      ByVal pBankNature As Short, ByVal MonthNo As Integer, _
+                                      ByVal FreezeUnFreezeReg As Integer, ByVal iStaffOther As Short, _
+                                      ByVal iCalculateTax As Short) As ReportDocument
+        Dim mReport As New clsCallReport
+        Dim cmd As System.Data.Common.DbCommand = Nothing
+        Dim DTReport As New System.Data.DataTable
+        Try
+            blndata = False
+            If mReport.GetReport(180, RptFileTypeEnum.rpt, True) = False Then Return Nothing
+            If mFBrCode <= 0 And mTBrcode <= 0 Then
+                mFBrCode = mBranchCode
+                mTBrcode = mBranchCode
+            End If
+            Dim m As String = If(DBType = DataBaseTypeEnum.ORACLE, ":", "@")
+            cmd = GetDataCommand("select L.BranchCode,L.TrnDate,L.Acno,a.Name,L.LockerType,L.LockerNumber as LockerNo,L.Amount as RentPaid,L.PeriodFrom,L.PeriodTo," & _
+                                 GetIsNullForSQL() & "(L.PenalAmount,0) as PenalAmount," & GetIsNullForSQL() & "(L.ServiceTaxAmount,0) as ServiceTaxAmount " & _
+                                 " from TrnLocker L inner join Accounts a on a.Acno = L.Acno " & _
+                                 " where L.BranchCode between " & m & "FBr and " & m & "TBr and L.TrnDate between " & m & "StDate and " & m & "EnDate" & _
+                                 " and L.LockerType between " & m & "StType and " & m & "EnType and L.LockerNumber between " & m & "StNo and " & m & "EnNo" & _
+                                 " and L.Acno between " & m & "StAcNo and " & m & "EnAcNo and L.Amount between " & m & "StAmt and " & m & "EnAmt" & _
+                                 " order by L.BranchCode,L.LockerType,L.LockerNumber,L.TrnDate")
+            Dim names() As String = {"FBr", "TBr", "StDate", "EnDate", "StType", "EnType", "StNo", "EnNo", "StAcNo", "EnAcNo", "StAmt", "EnAmt"}
+            Dim values() As Object = {mFBrCode, mTBrcode, CDate(varStDate), CDate(varEnDate), (strStLockerType & "").Trim.ToUpper, (strEnLockerType & "").Trim.ToUpper, _
+                                      lngStLockerNo, lngEnLockerNo, dblStAcNo, dblEnAcNo, curStAmt, curEnAmt}
+            For i As Integer = 0 To names.Length - 1
+                Dim p As System.Data.Common.DbParameter = cmd.CreateParameter()
+                p.ParameterName = m & names(i)
+                p.Value = values(i)
+                cmd.Parameters.Add(p)
+            Next
+            Using da As System.Data.Common.DbDataAdapter = System.Data.Common.DbProviderFactories.GetFactory(cmd.Connection).CreateDataAdapter()
+                da.SelectCommand = cmd
+                da.Fill(DTReport)
+            End Using
+            AddToLog("GetLockerRentRecRegister", cmd.CommandText)
+            If DTReport.Rows.Count <= 0 Then Return Nothing
+
+            mReport.m_Report.Database.Tables(0).SetDataSource(DTReport)
+            ' As in the sibling registers, a text object missing from the layout leaves its heading unset.
+            Try
+                CType(mReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtbrname"), TextObject).Text = gStrRepHeader
+                CType(mReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtRepTitle"), TextObject).Text = "Locker Rent Received Register From Date " & CDate(varStDate).ToString("dd/MMM/yyyy") & _
+                                                                       " To " & CDate(varEnDate).ToString("dd/MMM/yyyy") & ", As On " & CDate(mWorkingDate).ToString("dd/MM/yyyy")
+                CType(mReport.m_Report.ReportDefinition.Areas("PageFooterArea1").Sections(0).ReportObjects("txtSysdate"), TextObject).Text = "System Date : " & Today.ToString("dd/MM/yyyy") & _
+                                                                       " Time : " & TimeOfDay.ToString("HH:mm")
+                CType(mReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtuserid"), TextObject).Text = "UserID : " & UserId & " / " & TerminalId
+            Catch ex As Exception
+            End Try
+            blndata = True
+            Return mReport.m_Report
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "GetLockerRentRecRegister", g_modName, True)
+        Finally
+            If cmd IsNot Nothing Then cmd.Dispose()
+            cnClose()
+        End Try
+    End Function
+
+    ''' <summary>
     ''' Returns Nothing with blndata False when template 179 cannot be loaded or no sweeps
     ''' match. Otherwise it returns the bound report with blndata True.
     ''' </summary>

@@ -55,7 +55,7 @@ Partial Public Class clsReport5
                 ' The account list is fetched with the caller's own start date and lower amount,
                 ' before both are widened below. It is pasted as raw text into every IN (...)
                 ' clause that follows, so it must be blank or valid inside IN (...).
-                pZALDEVIAAcno = GetAboveTenLackNewZALDEVIA(True, Stdate, EnDate, StCurrentAmount, EnCurrentAmount, intCredit, intTrn, intOptCon, intOptInd, stAcno, EnAcno, mBranchCode, mWorkingDate, UserId, TerminalId, mCurrencyCode, stAcType, enAcType, pPO_DD_All, pBaseType, pGetDataTableOnly, intOptDaily)
+                pZALDEVIAAcno = GetAboveTenLackNewBCCB(True, Stdate, EnDate, StCurrentAmount, EnCurrentAmount, intCredit, intTrn, intOptCon, intOptInd, stAcno, EnAcno, mBranchCode, mWorkingDate, UserId, TerminalId, mCurrencyCode, stAcType, enAcType, pPO_DD_All, pBaseType, pGetDataTableOnly, intOptDaily)
                 If pZALDEVIAAcno.Trim <> "" Then mSql.Append(" and acno in (" & pZALDEVIAAcno.ToString & ")")
                 ' The ZALDEVIA run moves the start back to 1 April of the April-to-March year that
                 ' contains it. A start in April to December of year Y becomes 1 April of Y. A

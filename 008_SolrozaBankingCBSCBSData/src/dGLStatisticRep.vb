@@ -143,7 +143,7 @@ Partial Public Class dGLStatisticRep
             With cmdDeleteData
                 .CommandType = CommandType.Text
 
-                If MapDeleteRecord(strNo, Nothing, basGen.Conn) = False Then
+                If MapDeleteRecord(strNo) = False Then
                     If blnRollBack = True Then
                         If trnsDelete IsNot Nothing AndAlso trnsDelete.Connection IsNot Nothing Then
                             trnsDelete.Rollback()
