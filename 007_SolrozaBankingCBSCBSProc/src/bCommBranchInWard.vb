@@ -499,7 +499,7 @@ Public Class bCommBranchInWard
                     .ScrollID = 0
                     .TDBatchNumber = 0
 
-                    .Auto = 0
+                    .TrnAuto = 0
                     .InsertUpdateRecord(DataUpdateEnum.Insert)
 
                     ' VoucherGenMsg is only ever appended to in this class, so messages build up
@@ -536,7 +536,7 @@ Public Class bCommBranchInWard
                     '----------------------------13th Apr 2011-----------------------------
                     .ScrollID = lgScrollID
                     .TDBatchNumber = lgTDBatchNo
-                    .Auto = 0
+                    .TrnAuto = 0
 
                     .InsertUpdateRecord(DataUpdateEnum.Insert)
 
@@ -685,7 +685,7 @@ Public Class bCommBranchInWard
                     .ScrollID = 0
                     .TDBatchNumber = 0
 
-                    .Auto = 0
+                    .TrnAuto = 0
                     .InsertUpdateRecord(DataUpdateEnum.Insert)
 
                     VoucherGenMsg = VoucherGenMsg & (String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0265"), .TrnAuto, pAmt)) & "|"
@@ -719,7 +719,7 @@ Public Class bCommBranchInWard
                     '----------------------------13th Apr 2011-----------------------------
                     .ScrollID = lgScrollID
                     .TDBatchNumber = lgTDBatchNo
-                    .Auto = 0
+                    .TrnAuto = 0
 
                     .InsertUpdateRecord(DataUpdateEnum.Insert)
 

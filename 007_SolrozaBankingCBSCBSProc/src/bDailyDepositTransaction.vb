@@ -2069,7 +2069,7 @@ Public Class bDailyDepositTransaction
 			lObjDDTrn = New dDailyDepositTransaction
 
 			If GetBankNature() = 11 Then
-				MarkDailyDepTrnAsCommGen = lObjDDTrn.MarkDailyDepTrnAsCommGenKUCB(pStrAgentsProcessed, pFromDate, pToDate, pBranchCode)
+				MarkDailyDepTrnAsCommGen = lObjDDTrn.MarkDailyDepTrnAsCommGenBRISAREL(pStrAgentsProcessed, pFromDate, pToDate, pBranchCode)
 			Else
 				MarkDailyDepTrnAsCommGen = lObjDDTrn.MarkDailyDepTrnAsCommGen(pStrAgentsProcessed, pFromDate, pToDate)
 			End If
@@ -2571,9 +2571,9 @@ Public Class bDailyDepositTransaction
 			lDDTrn = New dDailyDepositTransaction
 
 			If pIsForDetRep = 0 Then
-				lDTTmp = lDDTrn.GetListForAgentCommissionMonthWiseKUCB(pFromAgent, pToAgent, pFromDate, pToDate, pBranchCode, pIsForReport, fromAcType, toAcType, CheckexcessBal)
+				lDTTmp = lDDTrn.GetListForAgentCommissionMonthWiseBRISAREL(pFromAgent, pToAgent, pFromDate, pToDate, pBranchCode, pIsForReport, fromAcType, toAcType, CheckexcessBal)
 			Else
-				lDTTmp = lDDTrn.GetListForAgentCommissionMonthWiseKUCBForDetailRep(pFromAgent, pToAgent, pFromDate, pToDate, pBranchCode, pIsForReport, fromAcType, toAcType, CheckexcessBal)
+				lDTTmp = lDDTrn.GetListForAgentCommissionMonthWiseBRISARELForDetailRep(pFromAgent, pToAgent, pFromDate, pToDate, pBranchCode, pIsForReport, fromAcType, toAcType, CheckexcessBal)
 			End If
 			If lDTTmp Is Nothing Then
 				Return Nothing
@@ -2634,7 +2634,7 @@ Public Class bDailyDepositTransaction
 			lObjChrgCalc = New bChargeCalc
 			lObjCHgSubPat = New bChargesSubPattern
 
-			lDTTmp = lDDTrn.GetListForAgentCommissionMonthWiseKUCB(pFromAgentCode, pToAgentCode, pFromDate, pToDate, pBranchCode, , fromAcType, toAcType)
+			lDTTmp = lDDTrn.GetListForAgentCommissionMonthWiseBRISAREL(pFromAgentCode, pToAgentCode, pFromDate, pToDate, pBranchCode, , fromAcType, toAcType)
 
 			lObjBranch.GetRecord(pBranchCode)
 

@@ -587,4 +587,41 @@ Partial Public Class bDailyTransactions
 
 #End Region
 
+    ''' <summary>
+    ''' Posts a pointer commission of pAmount to the commission P&amp;L account pAcno as a new,
+    ''' already authorised, system-generated voucher in the given scroll and batch. The current
+    ''' TrnProcessType and, unless pParticulars is given, the current Particulars are kept. A zero
+    ''' amount posts nothing and returns True.
+    ''' </summary>
+    Public Function GeneratePointerCommEntry(ByVal pAcno As Double, ByVal pBranchCode As Integer, ByVal pTrnDate As Object, ByVal pCrDr As TransactionNatureEnum, ByVal pTrnType As TransactionTypeEnum, ByVal pAmount As Decimal, ByVal pScrollID As Integer, ByVal pTDBatchNo As Integer, ByVal pEntryNode As Integer, ByVal pOperator As Integer, ByVal pCurrencyCode As String, ByVal pVoucherType As VoucherTypesEnum, ByVal pVoucherTakenFrom As ModuleTypesEnum, Optional ByVal pParticulars As String = "") As Boolean
+        Try
+            If pAmount = 0 Then Return True
+            mvarAcNo = pAcno
+            mvarBranchCode = pBranchCode
+            mvarTrnDate = pTrnDate
+            mvarCrDr = pCrDr
+            mvarTrnType = pTrnType
+            mvarAmount = pAmount
+            mvarDepositNumber = 0
+            mvarChequeNumber = 0
+            mvarCurrencyCode = pCurrencyCode
+            mvarVoucherType = pVoucherType
+            mvarVoucherTakenFrom = pVoucherTakenFrom
+            mvarScrollID = pScrollID
+            mvarTDBatchNumber = pTDBatchNo
+            mvarEntryNode = pEntryNode
+            mvarAuthorisationNode = pEntryNode
+            mvarOperator = pOperator
+            mvarSupervisor = pOperator
+            mvarAuthorised = EnumClass.YesNoEnum.Yes
+            mvarStatus = 0
+            mvarSystemGenerated = 1
+            mvarCashierAuto = 0
+            If pParticulars <> "" Then Particulars = pParticulars
+            Return InsertUpdateRecord(DataUpdateEnum.Insert)
+        Catch Excp As Exception
+            Throw LANVOVEXError(Excp, "GeneratePointerCommEntry", g_modName)
+        End Try
+    End Function
+
 End Class

@@ -2473,7 +2473,7 @@ Public Class bLoanDetails
                 mvarDailyTrnClass.TrnDate = pWorkingdate
                 mvarDailyTrnClass.CrDr = EnumClass.TransactionNatureEnum.Debit
                 mvarDailyTrnClass.TrnType = 1 ' Cash
-                mvarDailyTrnClass.AcType = CShort(mvarDailyTrnClass.GetAcType(mdcLoanProcessingCharges))
+                mvarDailyTrnClass.AcType = CShort(mvarDailyTrnClass.gAccountType(mdcLoanProcessingCharges))
                 mvarDailyTrnClass.AcNo = mdcLoanProcessingCharges
                 ' Currency follows the loan account pAcNo, not the account posted to.
                 mvarDailyTrnClass.CurrencyCode = gAcCurrency(pAcNo)
@@ -2504,7 +2504,7 @@ Public Class bLoanDetails
                 mvarDailyTrnClass.TrnDate = pWorkingdate
                 mvarDailyTrnClass.CrDr = EnumClass.TransactionNatureEnum.Transfer
                 mvarDailyTrnClass.TrnType = 3 'TRANSFER
-                mvarDailyTrnClass.AcType = CShort(mvarDailyTrnClass.GetAcType(pTrfAcNo))
+                mvarDailyTrnClass.AcType = CShort(mvarDailyTrnClass.gAccountType(pTrfAcNo))
                 mvarDailyTrnClass.AcNo = pTrfAcNo
                 mvarDailyTrnClass.CurrencyCode = gAcCurrency(pAcNo)
                 mvarDailyTrnClass.ChequeNumber = 0
@@ -2550,7 +2550,7 @@ Public Class bLoanDetails
                 mvarDailyTrnClass.CrDr = EnumClass.TransactionNatureEnum.Credit
 
                 mvarDailyTrnClass.TrnType = 3
-                mvarDailyTrnClass.AcType = CShort(mvarDailyTrnClass.GetAcType(mdcLoanProcessingCharges))
+                mvarDailyTrnClass.AcType = CShort(mvarDailyTrnClass.gAccountType(mdcLoanProcessingCharges))
                 mvarDailyTrnClass.AcNo = mdcLoanProcessingCharges
                 mvarDailyTrnClass.ChequeNumber = 0
                 mvarDailyTrnClass.Amount = pChgAmt

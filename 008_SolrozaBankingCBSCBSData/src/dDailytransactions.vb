@@ -524,4 +524,179 @@ Partial Public Class dDailytransactions
     End Function
 
 
+#Region "Members called from the business layer (bDailyTransactions, uDailyTransactions, uCleringTransactions)"
+
+    ''' <summary>
+    ''' Runs sql with the values bound in order to @p0, @p1, ... and returns the rows. Columns are
+    ''' left writable, since callers fill computed columns such as cmexch row by row.
+    ''' </summary>
+    Private Function OpenParamTable(ByVal sql As String, ByVal ParamArray pValues() As Object) As DataTable
+        Dim dt As New DataTable(TableName)
+        Dim cmd As DbCommand = Nothing
+        Try
+            cmd = GetDataCommand(sql)
+            AddParams(cmd, pValues)
+            Using rd As DbDataReader = cmd.ExecuteReader()
+                dt.Load(rd)
+            End Using
+            For Each col As DataColumn In dt.Columns
+                col.ReadOnly = False
+            Next
+            Return dt
+        Finally
+            If cmd IsNot Nothing Then cmd.Dispose()
+            cnClose()
+        End Try
+    End Function
+
+    ''' <summary>Runs an update with the values bound in order to @p0, @p1, ... and returns the rows changed.</summary>
+    Private Function ExecuteParamQuery(ByVal sql As String, ByVal ParamArray pValues() As Object) As Integer
+        Dim cmd As DbCommand = Nothing
+        Try
+            cmd = GetDataCommand(sql)
+            AddParams(cmd, pValues)
+            Return cmd.ExecuteNonQuery()
+        Finally
+            If cmd IsNot Nothing Then cmd.Dispose()
+            cnClose()
+        End Try
+    End Function
+
+    Private Sub AddParams(ByVal cmd As DbCommand, ByVal pValues() As Object)
+        For i As Integer = 0 To pValues.Length - 1
+            Dim prm As DbParameter = cmd.CreateParameter()
+            prm.ParameterName = "@p" & i
+            prm.Value = If(pValues(i), DBNull.Value)
+            cmd.Parameters.Add(prm)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Posts pAmount to the account's balance the way the insert procedure does on passing:
+    ''' credits (CrDr 1-3) add and debits (CrDr 4 and above) subtract, and a deletion
+    ''' (TransDeletion, UpdateDelete) turns the sign round. Base type 1 (GL/PL) moves GLPL and,
+    ''' away from branch 9999, BranchGLPL; base types 2-5 move AccountMaster.ClearBalance and the
+    ''' account type's GL head; base type 6 (term deposits) moves only the GL head.
+    ''' </summary>
+    Public Function UpdateBalance(ByVal pAcNo As Double, ByVal pCrDr As Short, ByVal pAmount As Decimal, ByVal pTrnProcessType As EnumClass.TransProcessEnum, ByVal pBaseType As Short, ByVal pBranchCode As Integer) As Boolean
+        Try
+            Dim amt As Decimal = SignedBalanceAmount(pCrDr, pAmount, pTrnProcessType)
+            If amt = 0 Then Return True
+
+            Dim glAcno As Double = 0
+            Dim acType As Integer = 0
+            Dim dt As DataTable = OpenParamTable("select a.actype, " & GetIsNullForSQL() & "(a1.glaccountnumber,0) as glacno from accounts a, accounttype a1" &
+                                                 " where a.acno=@p0 and a.actype=a1.code and a.currencycode=a1.currencycode", pAcNo)
+            If dt.Rows.Count > 0 Then
+                acType = Val(dt.Rows(0)("actype") & "")
+                glAcno = Val(dt.Rows(0)("glacno") & "")
+            End If
+            If pBranchCode = 9999 Then glAcno = 0
+
+            Select Case pBaseType
+                Case 1
+                    UpdateGLBalance(pAcNo, pBranchCode, amt)
+                    If acType = 2 And glAcno > 0 Then UpdateGLBalance(glAcno, pBranchCode, amt)
+                Case 2 To 5
+                    ExecuteParamQuery("update accountmaster set clearbalance=" & GetIsNullForSQL() & "(clearbalance,0) + @p0 where acno=@p1", amt, pAcNo)
+                    If glAcno > 0 Then UpdateGLBalance(glAcno, pBranchCode, amt)
+                Case 6
+                    If glAcno > 0 Then UpdateGLBalance(glAcno, pBranchCode, amt)
+            End Select
+            Return True
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "UpdateBalance", g_modName, True)
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' The amount UpdateBalance adds to the balance: credits (CrDr 1-3) count plus and debits
+    ''' minus; a deletion turns the sign round. For example a debit of 100 gives -100, and the
+    ''' deletion of that debit gives +100.
+    ''' </summary>
+    Public Shared Function SignedBalanceAmount(ByVal pCrDr As Short, ByVal pAmount As Decimal, ByVal pTrnProcessType As EnumClass.TransProcessEnum) As Decimal
+        Dim amt As Decimal = pAmount
+        If pCrDr > 3 Then amt = -amt
+        If pTrnProcessType = EnumClass.TransProcessEnum.TransDeletion Or pTrnProcessType = EnumClass.TransProcessEnum.UpdateDelete Then amt = -amt
+        Return amt
+    End Function
+
+    Private Sub UpdateGLBalance(ByVal pGLAcno As Double, ByVal pBranchCode As Integer, ByVal pAmount As Decimal)
+        ExecuteParamQuery("update glpl set clearbalance=" & GetIsNullForSQL() & "(clearbalance,0) + @p0 where acno=@p1", pAmount, pGLAcno)
+        If pBranchCode <> 9999 Then
+            ExecuteParamQuery("update branchglpl set closingbalance=" & GetIsNullForSQL() & "(closingbalance,0) + @p0 where acno=@p1 and branchcode=@p2", pAmount, pGLAcno, pBranchCode)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' The vouchers of one transfer scroll entered at lgBranchId, in entry order, with zero
+    ''' columns for the exchange/commission figures the business layer fills in. Deletion_ID 0
+    ''' gives the live vouchers; any other value gives those whose status is that value.
+    ''' </summary>
+    Public Function GetTrnLstForTransferByScroll(ByVal lgScrollId As Integer, ByVal lgBranchId As Integer, Optional ByVal Deletion_ID As Short = 0) As DataTable
+        Try
+            Return OpenParamTable("select d.*, 0.0 as cmexch, 0.0 as commission, 0.0 as serviceTax, 0.0 as LockerPenal, 0.0 as MOFCrDiffAmt, 0.0 as MOFDrDiffAmt" &
+                                  " from dailytransactions d where d.scrollid=@p0 and d.transactioncode=@p1 and " & GetIsNullForSQL() & "(d.status,0)=@p2 order by d.auto",
+                                  lgScrollId, lgBranchId, Deletion_ID)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "GetTrnLstForTransferByScroll", g_modName, True)
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' The live vouchers of one transfer scroll of pBranchCode dated pTrnDate, with a zero cmexch
+    ''' column the business layer fills in. pWorkingDate is not used for the selection.
+    ''' </summary>
+    Public Function GetTransListByTransferScrollID(ByVal pBranchCode As Integer, ByVal pScrollID As Integer, ByVal pTrnDate As Object, ByVal pWorkingDate As Object) As DataTable
+        Try
+            Return OpenParamTable("select d.*, 0.0 as cmexch from dailytransactions d where d.scrollid=@p0 and d.transactioncode=@p1 and d.trndate=@p2 and " &
+                                  GetIsNullForSQL() & "(d.status,0)=0 order by d.auto", pScrollID, pBranchCode, CDate(pTrnDate))
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "GetTransListByTransferScrollID", g_modName, True)
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Hands the unauthorised vouchers of a scroll to another node and/or operator (a value of 0
+    ''' leaves that field as it is). True when at least one voucher was changed.
+    ''' </summary>
+    Public Function UpdateUnTallyTransferBatchByOprOrNode(ByVal lgBranchId As Integer, ByVal lgScrollId As Integer, ByVal lgNewNode As Integer, ByVal lgNewOpr As Integer) As Boolean
+        Try
+            Dim sets As New List(Of String)
+            If lgNewNode > 0 Then sets.Add("entrynode=@p2")
+            If lgNewOpr > 0 Then sets.Add("operator=@p3")
+            If sets.Count = 0 Then Return False
+            Return ExecuteParamQuery("update dailytransactions set " & String.Join(",", sets) & " where transactioncode=@p0 and scrollid=@p1 and " &
+                                     GetIsNullForSQL() & "(authorised,0)=0 and " & GetIsNullForSQL() & "(status,0)=0", lgBranchId, lgScrollId, lgNewNode, lgNewOpr) > 0
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "UpdateUnTallyTransferBatchByOprOrNode", g_modName, True)
+        End Try
+    End Function
+
+    ''' <summary>True when the token is held by a live, not yet authorised voucher of the branch.</summary>
+    Public Function IsTokenInTrn(ByVal pTokenID As String, ByVal pBranchCode As Integer) As Boolean
+        Try
+            Return OpenParamTable("select auto from dailytransactions where tokenid=@p0 and branchcode=@p1 and " & GetIsNullForSQL() & "(status,0)=0 and " &
+                                  GetIsNullForSQL() & "(authorised,0)=0", pTokenID, pBranchCode).Rows.Count > 0
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "IsTokenInTrn", g_modName, True)
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' True when the draft (issuing branch, series, number) is already being paid by a live debit
+    ''' voucher that is not yet authorised, so a second payment must wait.
+    ''' </summary>
+    Public Function CheckDDPaidInUnAuthorisedLst(ByVal lgRemitBr As Integer, ByVal sInstrAlpha As String, ByVal lgInstrNo As Integer) As Boolean
+        Try
+            Return OpenParamTable("select d.auto from dailytransactions d, trnremitdetails r where r.auto=d.auto and r.branchcode=d.branchcode and r.trndate=d.trndate" &
+                                  " and r.rembranchcode=@p0 and r.instrumentalpha=@p1 and r.instrumentnumber=@p2 and d.crdr>3 and " &
+                                  GetIsNullForSQL() & "(d.status,0)=0 and " & GetIsNullForSQL() & "(d.authorised,0)=0", lgRemitBr, sInstrAlpha, lgInstrNo).Rows.Count > 0
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "CheckDDPaidInUnAuthorisedLst", g_modName, True)
+        End Try
+    End Function
+
+#End Region
+
 End Class
