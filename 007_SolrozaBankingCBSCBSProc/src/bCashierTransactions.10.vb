@@ -312,7 +312,7 @@ Partial Public Class bCashierTransactions
 
     Private Function isGLPLInterBranchAc(ByVal pTrnBrCode As Integer,
                                          ByVal pAcno As Double,
-                                         ByRef pOutOperatingBrCode As Integer) As Boolean
+                                         Optional ByRef pOutOperatingBrCode As Integer = 0) As Boolean
 
         Dim objGLPL As bGLPL
         Try

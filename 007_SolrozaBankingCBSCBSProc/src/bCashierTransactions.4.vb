@@ -488,7 +488,7 @@ Partial Public Class bCashierTransactions
                     End If
                     If mvarOldOptionId = 9 Then
                         'consolidated cashier entry, do multiple rejects
-                        dtTrans = MyDailyTrn.GetListForMultipleDepTakenFromCashier(mvarBranchCode, mvarTrnDate, mvarAuto)
+                        dtTrans = MyDailyTrn.GetListForMultipleDepTakenFromCashier(mvarBranchCode, mvarTrnDate, mvarAuto, TransactionAuthoriseEnum.NA)
                         strAccounts = GetStrings(dtTrans, "^", "|")
                         dblAccounts = Split(strAccounts, "|")
                         ' The loop stops one short of UBound, which matches a string where every

@@ -378,8 +378,8 @@ Partial Public Class bCashierTransactions
     ''' mvarCurrencyCode. Otherwise poutTellerAcno stays 0.
     ''' </summary>
     Private Function GetTellerGLAcno(ByVal pUserID As Integer, _
-                                  ByRef poutTellerAcno As Double, ByRef sMsg As String, _
-                                  ByRef poutTellerGLAcEntryReqd As Boolean) As Boolean
+                                  ByRef poutTellerAcno As Double, Optional ByRef sMsg As String = "", _
+                                  Optional ByRef poutTellerGLAcEntryReqd As Boolean = False) As Boolean
         Dim objBankPara As bBankParameters
         Dim objCashierAccounts As bCashierAccounts
 
