@@ -28,7 +28,7 @@ Partial Public Class bNpaCal
         Dim mNarration As String
         Try
             objVoucher = New dAccountType
-            dtParameter = objVoucher.GetRecord(gAcType(pAcno), pCurrencyCode)
+            dtParameter = objVoucher.GetRecord(gAccountType(pAcno), pCurrencyCode)
             If dtParameter.Rows.Count = 0 Then
                 ' The message ends with a separator so callers can append further messages.
                 pOutErrStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg1080") & "|"
@@ -43,7 +43,7 @@ Partial Public Class bNpaCal
                 ' posted.
                 If mIntNPAReceivableAcNo > 0.0# And mIntIndAcno > 0 Then
                     If mIntIndAcno > 0 Then
-                        .AcNo = mIntIndAcno : .BranchCode = gBranchCode(pAcno) : .AcType = gAcType(.AcNo)
+                        .AcNo = mIntIndAcno : .BranchCode = gBranchCode(pAcno) : .AcType = gAccountType(.AcNo)
                         .CrDr = TransactionNatureEnum.Debit : .TrnType = TransType.Contra
                         .VoucherType = VoucherTypesEnum.Debit : .VoucherTakenFrom = ModuleTypesEnum.Advance
                         ' Debit on the indicated interest account and credit on the receivable
@@ -57,7 +57,7 @@ Partial Public Class bNpaCal
                         ' The credit leg reuses the same voucher object, so branch, voucher type,
                         ' operator, supervisor, nodes, authorisation and currency values carry
                         ' over from the debit leg; only the fields set here change.
-                        .AcNo = mIntNPAReceivableAcNo : .AcType = gAcType(.AcNo) : .CrDr = TransactionNatureEnum.Credit : .TrnType = TransType.Contra : .Amount = pIntInd3Amt
+                        .AcNo = mIntNPAReceivableAcNo : .AcType = gAccountType(.AcNo) : .CrDr = TransactionNatureEnum.Credit : .TrnType = TransType.Contra : .Amount = pIntInd3Amt
                         .TrnProcessType = TransProcessEnum.TransferTransactionOpr : .Particulars = "Receivable Interest Reversed Against Party A/c# " & pAcno
                         .InsertUpdateRecord(DataUpdateEnum.Insert)
                     End If

@@ -679,7 +679,7 @@ Public Class bIntCalc
                             ' The calculator reads a single-account row built as of the working
                             ' date, with the same branch, number and type as both lower and upper
                             ' bound. It must be set before the calculation call.
-                            drloan1 = .sSetdataRowForAdvInt(FetchWorkingDate, gBranchCode(pAcno), gBranchCode(pAcno), GetDoubleValue(pAcno), GetDoubleValue(pAcno), gAcType(pAcno), gAcType(pAcno), False, False, 2)
+                            drloan1 = .sSetdataRowForAdvInt(FetchWorkingDate(gBranchCode(pAcno)), gBranchCode(pAcno), gBranchCode(pAcno), GetDoubleValue(pAcno), GetDoubleValue(pAcno), gAccountType(pAcno), gAccountType(pAcno), False, False, 2)
                             .drLoan = drloan1
                             .fFindLoanInt(pAcno, True)
                         Else
@@ -712,7 +712,7 @@ Public Class bIntCalc
                                 .BackDateCrDr = 0
                             End If
                             Dim drloan1 As DataRow
-                            drloan1 = .sSetdataRowForAdvInt(FetchWorkingDate, gBranchCode(pAcno), gBranchCode(pAcno), GetDoubleValue(pAcno), GetDoubleValue(pAcno), gAcType(pAcno), gAcType(pAcno), False, False, 2)
+                            drloan1 = .sSetdataRowForAdvInt(FetchWorkingDate(gBranchCode(pAcno)), gBranchCode(pAcno), gBranchCode(pAcno), GetDoubleValue(pAcno), GetDoubleValue(pAcno), gAccountType(pAcno), gAccountType(pAcno), False, False, 2)
                             .drLoan = drloan1
                             .fFindCCODTODInt(pAcno, WorkingDate)
                         End If
@@ -812,7 +812,7 @@ Public Class bIntCalc
                         .ChkDebit = 1
                         If IsCalledFromAcClose = True Then
                             Dim drloan1 As DataRow
-                            drloan1 = bSbLonCalc.sSetdataRowForLoanInt(FetchWorkingDate, gBranchCode(pAcno), gBranchCode(pAcno), GetDoubleValue(pAcno), GetDoubleValue(pAcno), gAcType(pAcno), gAcType(pAcno), False, False, 1, True)
+                            drloan1 = bSbLonCalc.sSetdataRowForLoanInt(FetchWorkingDate(gBranchCode(pAcno)), gBranchCode(pAcno), gBranchCode(pAcno), GetDoubleValue(pAcno), GetDoubleValue(pAcno), gAccountType(pAcno), gAccountType(pAcno), False, False, 1, True)
                             bSbLonCalc.drLoan = drloan1
                             bSbLonCalc.fFindLoanInt(pAcno, True)
                         Else
@@ -1303,7 +1303,7 @@ Public Class bIntCalc
             obLateIntLog = New bLateIntLog
             AcType = New bAccountTypeBr
             Dim SBType As Short
-            SBType = gAcType(pAcno)
+            SBType = gAccountType(pAcno)
             If AcType.GetRecord(SBType, mBranchCode, mCurrencyCode) Then
                 objbirm.GetRecord(pAcno, InterestRateTypeEnum.DebitInterestRate, mWorkingDate)
                 mlintrate = objbirm.Rate1

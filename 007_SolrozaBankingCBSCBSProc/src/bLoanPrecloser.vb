@@ -630,7 +630,7 @@ Public Class bLoanPrecloser
                 .AcNo = AcNo
                 ' AcType and CurrencyCode are looked up from .AcNo, so they must be set after AcNo
                 ' is assigned.
-                .AcType = gAcType(.AcNo)
+                .AcType = gAccountType(.AcNo)
                 ' The posted amount is the cleared cheque's amount, not this record's Amount.
                 .Amount = objClgTrn.Amount
                 .BranchCode = objClgTrn.BranchCode
@@ -669,7 +669,7 @@ Public Class bLoanPrecloser
                     .AcNo = objClgTrn.Acno
                     .DepositNumber = 0
                     .Particulars = "Loan Precloser Against A/c No " & AcNo & " Clg Chq No:" & objClgTrn.ChequeNumber
-                    .AcType = gAcType(objClgTrn.Acno)
+                    .AcType = gAccountType(objClgTrn.Acno)
                     .CrDr = TransactionNatureEnum.enmNDr
                     .ChequeNumber = 0
                     .ChequeDate = .TrnDate

@@ -236,7 +236,7 @@ Public Class bLoanRebate
 				.BranchCode = mvarBranchCode
 				.TrnDate = mvarCalcDate
 				.CrDr = mCrDR
-				.AcType = gAcType(mAcno)
+				.AcType = gAccountType(mAcno)
 				.TrnType = ModuleTypesEnum.Loans
 				.Particulars = mParticulars
 				.EntryNode = mTerminalId

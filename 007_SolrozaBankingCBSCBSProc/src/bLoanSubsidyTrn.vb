@@ -517,7 +517,7 @@ Public Class bLoanSubsidyTrn
             Dim ValueAuto As Integer
             With myDailyTrN
                 .AcNo = AcNo
-                .AcType = gAcType(AcNo)
+                .AcType = gAccountType(AcNo)
                 ' The amount credited comes from the clearing transaction, not from this
                 ' record's Amount.
                 .Amount = mClgTrn.Amount
@@ -548,7 +548,7 @@ Public Class bLoanSubsidyTrn
                     .AcNo = mClgTrn.Acno
                     .DepositNumber = 0
                     .Particulars = "Loan Subsidy Against A/c No " & AcNo & " Clg Chq No:" & mClgTrn.ChequeNumber
-                    .AcType = gAcType(mClgTrn.Acno)
+                    .AcType = gAccountType(mClgTrn.Acno)
                     ' Posted as a journal debit to the clearing transaction's account, so the
                     ' subsidy moves from that account into the loan.
                     .CrDr = TransactionNatureEnum.JournalDebit

@@ -21,7 +21,7 @@ Partial Public Class bNpaCal
         Dim NpaPrincipalDrAc As Double
         Dim oDailyTrn As bDailyTransactions
         Try
-            mAcType = gAcType(pAcno)
+            mAcType = gAccountType(pAcno)
 
             oAcType = New bAccountType
             ' If the account type record is not found, all four accounts stay 0, both voucher
@@ -54,7 +54,7 @@ Partial Public Class bNpaCal
                     End If
                     .TrnType = EnumTransactionType.TransferCr
                     .Amount = pIntProvAmt
-                    .AcType = gAcType(NpaIntCrAc)
+                    .AcType = gAccountType(NpaIntCrAc)
                     .VoucherType = VoucherTypesEnum.Transfer
                     .VoucherTakenFrom = ModuleTypesEnum.DayEnd
                     If pIsRevVch = True Then
@@ -80,7 +80,7 @@ Partial Public Class bNpaCal
                         If pIsRevVch = True Then
                             .CrDr = 3
                         End If
-                        .AcType = gAcType(.AcNo)
+                        .AcType = gAccountType(.AcNo)
                         .TrnProcessType = TransProcessEnum.DayEndProcess
                         If .InsertUpdateRecord(DataUpdateEnum.Insert) = True Then
 
@@ -102,7 +102,7 @@ Partial Public Class bNpaCal
                     End If
                     .TrnType = EnumTransactionType.TransferCr
                     .Amount = pPrinProvAmt
-                    .AcType = gAcType(NpaPrincipalCrAc)
+                    .AcType = gAccountType(NpaPrincipalCrAc)
                     If pIsRevVch = True Then
                         .Particulars = "NPA Principal Provision Reversal Against A/c# " & pAcno
                     Else
@@ -123,7 +123,7 @@ Partial Public Class bNpaCal
                         If pIsRevVch = True Then
                             .CrDr = 3
                         End If
-                        .AcType = gAcType(.AcNo)
+                        .AcType = gAccountType(.AcNo)
                         .TrnProcessType = TransProcessEnum.DayEndProcess
                         If .InsertUpdateRecord(DataUpdateEnum.Insert) = True Then
 
@@ -152,7 +152,7 @@ Partial Public Class bNpaCal
         Dim mOrgAcType As Integer
         Dim mAcType As Integer
         Try
-            mOrgAcType = gAcType(pAcno)
+            mOrgAcType = gAccountType(pAcno)
             mAcType = pNPAAcType
             ' An NPA type of 0 means it is taken from the loan's own account type. If that type
             ' has no NPA type either, its configured NpaInterestProvisionCr account is returned as
@@ -272,7 +272,7 @@ ExitProc:
             ' returns False without posting.
             If odBankParameters.GetNPAIntVchGenReq = 0 Then
 
-                reader = oAcType.GetRecord(gAcType(pAcno), pCurrencyCode)
+                reader = oAcType.GetRecord(gAccountType(pAcno), pCurrencyCode)
                 If reader.Rows.Count = 0 Then
                     pOutErrStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg1080") + "|"
                     Return False
@@ -292,7 +292,7 @@ ExitProc:
                     .AcNo = pAcno
                     .BranchCode = CInt(gBranchCode(pAcno))
                     .TrnDate = pWorkingDate
-                    .AcType = gAcType(pAcno)
+                    .AcType = gAccountType(pAcno)
                     .TrnType = EnumTransactionType.Int7Effect
                     .Amount = pIntInd7Amt
                     .Particulars = "Int7 Interest Party Effect"
@@ -318,7 +318,7 @@ ExitProc:
                             If oAccount > 0 Then
 
                                 .AcNo = oAccount
-                                .AcType = gAcType(oAccount)
+                                .AcType = gAccountType(oAccount)
                                 .CrDr = TransactionNatureEnum.Debit
                                 .TrnType = 26
                                 .VoucherType = VoucherTypesEnum.Transfer
@@ -330,7 +330,7 @@ ExitProc:
                             End If
                             If overdraftId > 0 Then
                                 .AcNo = overdraftId
-                                .AcType = gAcType(overdraftId)
+                                .AcType = gAccountType(overdraftId)
                                 .CrDr = TransactionNatureEnum.Credit
                                 .TrnType = EnumTransactionType.Int7Effect
                                 .Amount = pIntInd7Amt
@@ -435,7 +435,7 @@ ExitProc:
                         If IsReversed = 1 Then .CrDr = TransactionNatureEnum.Debit
                         .TrnType = EnumTransactionType.TransferCr
                         .Amount = mIntProvAmt
-                        .AcType = gAcType(NpaIntCrAc)
+                        .AcType = gAccountType(NpaIntCrAc)
                         .VoucherType = VoucherTypesEnum.Transfer
                         .VoucherTakenFrom = ModuleTypesEnum.DayEnd
                         If IsReversed Then
@@ -455,7 +455,7 @@ ExitProc:
                             .AcNo = NpaIntProvDrAc
                             .CrDr = TransactionNatureEnum.Debit
                             If IsReversed = 1 Then .CrDr = TransactionNatureEnum.Credit
-                            .AcType = gAcType(.AcNo)
+                            .AcType = gAccountType(.AcNo)
                             .TrnProcessType = TransProcessEnum.DayEndProcess
                             If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                 ' The row is marked as posted only after both legs are inserted. A
@@ -477,7 +477,7 @@ ExitProc:
                         If IsReversed = 1 Then .CrDr = TransactionNatureEnum.Debit
                         .TrnType = EnumTransactionType.TransferCr
                         .Amount = mIntProvAmt
-                        .AcType = gAcType(NpaPrincipalCrAc)
+                        .AcType = gAccountType(NpaPrincipalCrAc)
                         If IsReversed = 1 Then
                             .Particulars = "NPA Principal Provision Reversal Against A/c# " & mAcNo
                         Else
@@ -496,7 +496,7 @@ ExitProc:
                             .AcNo = NpaPrincipalDrAc
                             .CrDr = TransactionNatureEnum.Debit
                             If IsReversed = 1 Then .CrDr = TransactionNatureEnum.Credit
-                            .AcType = gAcType(.AcNo)
+                            .AcType = gAccountType(.AcNo)
                             .TrnProcessType = TransProcessEnum.DayEndProcess
                             If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                 oNpaCal.UpdateStatusWhileProvVchGen(Autoinc, pWorkingDate, IsReversed, NpaNature)

@@ -99,7 +99,7 @@ Partial Public Class bNpaCal : Inherits BusinessCommon
             End If
 
             intBankNature = CByte(GetBankNature())
-            intNPAType = Me.gAcType(pAcno)
+            intNPAType = Me.gAccountType(pAcno)
             objNPAIndAcMast = New biNPAINTIndicator
             Dim blnIsAcTypeApplicableForNPA As Boolean
             ' An account type with no NPA indicator record returns False with pOutError left

@@ -26,7 +26,7 @@ Partial Public Class bNewDate
                 .InitTrn()
                 .TransactionCode = 0
                 .AcNo = AcNo
-                .AcType = Me.gAcType(AcNo)
+                .AcType = Me.gAccountType(AcNo)
                 .DepositNumber = DepositNumber
                 .BranchCode = BranchCode
                 .TrnDate = WorkingDate
@@ -57,7 +57,7 @@ Partial Public Class bNewDate
                 VoucherType = 0
 
                 'Only in Sub Trns................
-                If Me.gAcType(.AcNo) = AccountTypeEnum.GLCash Then
+                If Me.gAccountType(.AcNo) = AccountTypeEnum.GLCash Then
                     ' Returning here leaves the result False, so the posting is skipped.
                     If objDaily.Accounts.GLPL Is Nothing Then Exit Function
 
@@ -105,7 +105,7 @@ Partial Public Class bNewDate
                 End If
 
                 'Only in Sub Trns
-                If Me.gAcType(.AcNo) = AccountTypeEnum.GLCash Then
+                If Me.gAccountType(.AcNo) = AccountTypeEnum.GLCash Then
                     If objDaily.Accounts.GLPL Is Nothing Then Exit Function
 
                     If objDaily.Accounts.GLPL.AccountNature = AccountNatureEnum.InstrumentIssue Then

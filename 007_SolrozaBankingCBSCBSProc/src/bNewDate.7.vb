@@ -32,7 +32,7 @@ Partial Public Class bNewDate
 
             With rsTemp
                 row = .NewRow
-                row!AcType = Me.gAcType(AcnoID)
+                row!AcType = Me.gAccountType(AcnoID)
                 row!AcNo = AcnoID
                 row!BaseType = Me.gBaseType(AcnoID)
                 row!Status = EnumClass.AccountStatusEnum.Allocated
@@ -272,7 +272,7 @@ ERR_PROC:
     Private Function GetNPAInterestCrAc(ByVal pBranchCode As Integer, ByVal pNPAAcType As Short, ByVal pAcno As Double, ByVal pCustNo As Integer, ByVal pName As String, ByVal pOpr As Integer, ByVal pEntryNode As Integer, ByVal pWorkingDate As Object, ByVal pCreateNewAcIfNotFound As Boolean, ByRef poutErrMsg As String) As Double
         On Error GoTo ERR_PROC
         ' lngCurAcno holds the account type of pAcno, not an account number.
-        Dim lngCurAcno As Short = Me.gAcType(pAcno)
+        Dim lngCurAcno As Short = Me.gAccountType(pAcno)
 
         Dim lngNPAAcType As Short = pNPAAcType
         Dim lngBaseType As Short

@@ -91,7 +91,7 @@ Partial Public Class bNpaCal
                 blnStatus = False
                 Exit Function
             End If
-            intOpp = Me.gAcType(pAcno)
+            intOpp = Me.gAccountType(pAcno)
 
             diNPAParam = New diNPAParameter()
             'Extrsecurity and ClearSecurity concept discontinued from .net. dated 6-dec-2011

@@ -82,7 +82,7 @@ Partial Public Class bNpaCal
             intNPASubCode = 0
 
             'check Interest Indicator is identified or not
-            LNPAAcType = gAcType(pAcno)
+            LNPAAcType = gAccountType(pAcno)
             lobjNPAIntInd = New biNPAINTIndicator
             ' The account type must have an interest indicator record. Without one, the method
             ' returns False and sets no error message.
@@ -413,7 +413,7 @@ Partial Public Class bNpaCal
 
         Try
             objNpaCal = New dNpaCal
-            NPABaseType = gAcType(pAcno)
+            NPABaseType = gAccountType(pAcno)
 
             objAccountType = New bAccountType
             objNpaCal.GetNPAProvisionExpense(NPABaseType, pNPACode, pCurrencyCode, dblNPABadDebtsGLNo, dblNPAAdvProv)
@@ -433,7 +433,7 @@ Partial Public Class bNpaCal
                     End If
                     .TrnType = TransactionTypeEnum.GLTransactions
                     .Amount = pdecPartyBalance
-                    .AcType = gAcType(.AcNo)
+                    .AcType = gAccountType(.AcNo)
                     If pIsRevVch = True Then
                         .Particulars = "NPA Principal Provision Reversal Against A/c# " & pAcno
                     Else
@@ -458,7 +458,7 @@ Partial Public Class bNpaCal
                         If pIsRevVch = True Then
                             .CrDr = TransactionNatureEnum.Credit
                         End If
-                        .AcType = gAcType(.AcNo)
+                        .AcType = gAccountType(.AcNo)
                         .TrnProcessType = TransProcessEnum.NPAProvision
                         .InsertUpdateRecord(DataUpdateEnum.Insert)
                     End If
@@ -479,7 +479,7 @@ Partial Public Class bNpaCal
                     End If
                     .TrnType = TransactionTypeEnum.GLTransactions
                     .Amount = pPrinProvAmt
-                    .AcType = gAcType(.AcNo)
+                    .AcType = gAccountType(.AcNo)
                     If pIsRevVch = True Then
                         .Particulars = "NPA Principal Provision Reversal Against A/c# " & pAcno
                     Else
@@ -503,7 +503,7 @@ Partial Public Class bNpaCal
                         If pIsRevVch = True Then
                             .CrDr = TransactionNatureEnum.Credit
                         End If
-                        .AcType = gAcType(.AcNo)
+                        .AcType = gAccountType(.AcNo)
                         .TrnProcessType = TransProcessEnum.NPAProvision
                         .InsertUpdateRecord(DataUpdateEnum.Insert)
                     End If

@@ -26,7 +26,7 @@ Partial Public Class bNpaCal
 
         Try
 
-            intAcType = Me.gAcType(pAcno)
+            intAcType = Me.gAccountType(pAcno)
 
             clsAcType = New bAccountType
             If clsAcType.GetRecord(intAcType, pCurrencyCode) = True Then
@@ -189,7 +189,7 @@ Partial Public Class bNpaCal
             decInt7 = clsAccountMaster.GetInt7Amount(pAcno)
 
             If decInt7 > 0 Then
-                intAcType = Me.gAcType(pAcno)
+                intAcType = Me.gAccountType(pAcno)
                 clsAcType = New bAccountType
                 clsAcType.GetRecord(intAcType, pCurrencyCode)
 
@@ -202,7 +202,7 @@ Partial Public Class bNpaCal
                         .CrDr = TransactionNatureEnum.Credit
                         .TrnType = TransactionTypesEnum.Clearing
                         .Amount = decInt7
-                        .AcType = Me.gAcType(.AcNo)
+                        .AcType = Me.gAccountType(.AcNo)
                         .Particulars = "NPA code -" & pNPACode & " inerest accrual Reverse Voucher For" & pAcno
                         .VoucherType = VoucherTypesEnum.Normal
                         .VoucherTakenFrom = ModuleTypesEnum.PopGenerated
@@ -218,7 +218,7 @@ Partial Public Class bNpaCal
                         If .InsertUpdateRecord(DataUpdateEnum.Customize) Then
                             .AcNo = clsAcType.InterestReceivableGLAcno
                             .CrDr = TransactionNatureEnum.Debit
-                            .AcType = Me.gAcType(.AcNo)
+                            .AcType = Me.gAccountType(.AcNo)
                             .TrnProcessType = TransProcessEnum.EndOfDay
                             Call .InsertUpdateRecord(DataUpdateEnum.Customize)
                         End If
@@ -328,7 +328,7 @@ Partial Public Class bNpaCal
                         .CrDr = TransactionNatureEnum.Debit
                         .TrnType = TransactionTypesEnum.Clearing
                         .Amount = dblGuaranteeAmount
-                        .AcType = Me.gAcType(.AcNo)
+                        .AcType = Me.gAccountType(.AcNo)
                         .VoucherType = VoucherTypesEnum.Normal
                         .VoucherTakenFrom = ModuleTypesEnum.PopGenerated
                         If IsvoucherReversed <> 0 Then
@@ -357,7 +357,7 @@ Partial Public Class bNpaCal
                             If IsvoucherReversed = 1 Then
                                 .CrDr = TransactionNatureEnum.Debit
                             End If
-                            .AcType = Me.gAcType(.AcNo)
+                            .AcType = Me.gAccountType(.AcNo)
                             .TrnProcessType = TransProcessEnum.EndOfDay
                             If .InsertUpdateRecord(DataUpdateEnum.Customize) = True Then
                                 'Direction to increase the Guaranteed Amount to honour the Outstanding Balance (Provision) amount for NPA Accounts
@@ -409,7 +409,7 @@ Partial Public Class bNpaCal
         Try
 
             clsAccountTypeData = New dAccountType
-            intAcType = Me.gAcType(pAcno)
+            intAcType = Me.gAccountType(pAcno)
 
             dtAcType = clsAccountTypeData.GetRecord(intAcType, pCurrencyCode)
             If dtAcType.Rows.Count = 0 Then
@@ -431,7 +431,7 @@ Partial Public Class bNpaCal
                     If dblIntReceivedAcno > 0 Then
                         .AcNo = dblIntReceivedAcno
                         .BranchCode = gBranchCode(pAcno)
-                        .AcType = Me.gAcType(dblIntReceivedAcno)
+                        .AcType = Me.gAccountType(dblIntReceivedAcno)
                         If blnReverse = True Then
                             .CrDr = TransactionNatureEnum.Debit
                         Else
@@ -460,7 +460,7 @@ Partial Public Class bNpaCal
                         ' operator, node, Authorised and CurrencyRate carry over from the
                         ' first leg.
                         .AcNo = dblIntReceivableAcno
-                        .AcType = Me.gAcType(dblIntReceivableAcno)
+                        .AcType = Me.gAccountType(dblIntReceivableAcno)
                         If blnReverse = True Then
                             .CrDr = TransactionNatureEnum.Debit
                         Else
@@ -475,7 +475,7 @@ Partial Public Class bNpaCal
 
                     If dblIntPayAcNo > 0 Then
                         .AcNo = dblIntPayAcNo
-                        .AcType = Me.gAcType(dblIntPayAcNo)
+                        .AcType = Me.gAccountType(dblIntPayAcNo)
                         If blnReverse = True Then
                             .CrDr = TransactionNatureEnum.Credit
                         Else
@@ -487,7 +487,7 @@ Partial Public Class bNpaCal
                         .Particulars = "Receivable Interest Debit Against Party A/c# " & pAcno
                         .InsertUpdateRecord(DataUpdateEnum.Customize)
                         .AcNo = pAcno
-                        .AcType = Me.gAcType(pAcno)
+                        .AcType = Me.gAccountType(pAcno)
                         If blnReverse = True Then
                             .CrDr = TransactionNatureEnum.Credit
                         Else

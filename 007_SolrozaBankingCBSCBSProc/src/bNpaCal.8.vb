@@ -72,7 +72,7 @@ Partial Public Class bNpaCal
                 NPAIdentificationForNonNPA = False
                 Exit Function
             End If
-            intTranCode = Me.gAcType(pAcno)
+            intTranCode = Me.gAccountType(pAcno)
 
             objNPAPara = New dNpaCal
             ' The account number is passed as both ends of the range, so only this account's row
