@@ -1209,7 +1209,7 @@ Public Class bIntCalc
                 mCrdrlateint = mCrdr
             End If
             mTrnType1 = mTrnType
-            mAcType = objbAcTypeBr.AcType(pAcno)
+            mAcType = gAccountType(pAcno)
             If objbAcTypeBr.GetRecord(mAcType, mBranchCode, mCurrCode) Then
                 mLateIntAcNo = objbAcTypeBr.LateIntAcno
             Else
@@ -1247,7 +1247,7 @@ Public Class bIntCalc
                 ' the fields set here change.
                 If bAc.GetRecord(mLateIntAcNo) Then
                     .AcNo = mLateIntAcNo
-                    .AcType = objbAcTypeBr.AcType(mLateIntAcNo)
+                    .AcType = gAccountType(mLateIntAcNo)
                     .CrDr = mCrdr
                     .TrnType = mTrnType1
                     .BranchCode = mBranchCode

@@ -200,7 +200,7 @@ Partial Public Class bLimitAccount
         End Try
     End Function
 
-    Public Function GetSecuritycodefromLimit(ByVal dblacno As Double, ByVal intLimitNo As Integer) As Integer
+    Public Function GetSecuritycodefromLimit(ByVal dblacno As Double, Optional ByVal intLimitNo As Integer = 0) As Integer
         Dim ObjLimit As dLimitAccount
         Try
             ObjLimit = New dLimitAccount

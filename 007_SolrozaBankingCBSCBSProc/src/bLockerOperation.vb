@@ -242,7 +242,7 @@ Public Class bLockerOperation : Inherits BusinessCommon
                 Exit Function
             End If
 
-            If (Configuration.ConfigurationManager.AppSettings.Item("BankShortName") + "").ToUpper = "ZALDEVIA" Then GoTo SkipPwdCheck
+            If (System.Configuration.ConfigurationManager.AppSettings.Item("BankShortName") + "").ToUpper = "ZALDEVIA" Then GoTo SkipPwdCheck
 
             If Trim(UCase(objAcno.Password)) <> Trim(UCase(strPassword)) Then
                 ErrorStr = GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1068") + "|" 'LockerAcnos

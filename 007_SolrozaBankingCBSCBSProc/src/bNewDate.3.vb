@@ -7,7 +7,17 @@ Partial Public Class bNewDate
     Inherits BusinessCommon
 
 #Region "Declarations"
-
+    ' Transaction type 3 is the transfer within the bank that the other postings of this class
+    ' (overdue GL transfers) also use.
+    Private Const vbTransferWithin As Short = 3
+    ' Voucher types of the lien payment and deposit transfer postings, taken as the voucher types
+    ' of the same meaning.
+    Private Const vcNewDeposit As Short = VoucherTypesEnum.VchrDailyDeposit
+    Private Const vcDDSMatured As Short = VoucherTypesEnum.DailyDepositPayment
+    Private Const vcFDMatured As Short = VoucherTypesEnum.MaturedDepositPayment
+    Private Const vcTDMatured As Short = VoucherTypesEnum.Term_Deposit_Maturity_Transfer
+    Private Const vcFDInterestAdvance As Short = VoucherTypesEnum.Term_Deposit_Interest_Payment
+    Private Const vcAdvisory As Short = VoucherTypesEnum.cDebitAdvice
 
 #End Region
 

@@ -115,7 +115,7 @@ Partial Public Class bNewDate
                 .BranchCode = rsMain.Rows(pRowno).Item("BranchCode")
                 .Acno = rsMain.Rows(pRowno).Item("TDLinkAccount") ' AccountNumber
                 .Status = 1 'Deposit Status
-                .Scheme = GetScheme(rsMain.Rows(pRowno).Item("TDLinkAccount")) 'Scheme
+                .Scheme = gAccountType(rsMain.Rows(pRowno).Item("TDLinkAccount")) 'Scheme
                 .DepositNumber = DepNo ' DepositNumber 'Deposit Number
                 .ReceiptNumber = "" 'ReceiptNumber
                 .DepositDate = WorkingDate 'DepositDate

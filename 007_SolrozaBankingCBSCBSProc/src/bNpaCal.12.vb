@@ -122,7 +122,7 @@ Partial Public Class bNpaCal
                 Exit Function
             End If
 
-            intSubCode = gSubCode(pAcno)
+            intSubCode = gAccountType(pAcno)
 
             objDNpa = New dNpaCal
             ' Nature 11 projections read account detail through the projection query; every

@@ -14,6 +14,10 @@ Partial Public Class bNpaCal
 #End Region
 
 #Region "Common Member"
+    ' Status of an NPA account master record: 1 is the current (entered) record, 9 a closed
+    ' (deleted) one, as the other NPA runs of this class set them.
+    Private Const Record_Entered As Short = 1
+    Private Const Record_Deleted As Short = 9
 
 #End Region
 

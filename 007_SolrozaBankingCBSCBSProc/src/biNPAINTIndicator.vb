@@ -11,6 +11,9 @@ Public Class biNPAINTIndicator
     Inherits BusinessCommon
 
     Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.biNPAINTIndicator"
+    ' Value logged in the authorised slot of the change history of this parameter screen; the
+    ' sibling NPA parameter screen (biNPAParameter) logs 1 there.
+    Private Const MDL_PARAMETERS As Short = 1
 
     ''' <summary>
     ''' Backing fields for the properties. A reason value of 0 means "not set": it is stored as
