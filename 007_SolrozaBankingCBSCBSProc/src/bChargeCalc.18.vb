@@ -1,5 +1,4 @@
 Imports Solroza.Banking.CBS.Enums
-Imports Solroza.Banking.CBS.Enums
 Imports Solroza.Banking.CBS.CBSData
 Imports Solroza.Banking.CBS.CBSCommon
 Imports System.Web
@@ -146,11 +145,11 @@ Partial Public Class bChargeCalc
                                     ' stays empty; the breakup still gets the method and charge
                                     ' lines.
                                     If lrsSTaxAddOns.Rows.Count = 0 Then Exit Function
-                                    For Each objrow As Data.DataRow In lrsSTaxAddOns.Rows
+                                    For Each objAddOnRow As Data.DataRow In lrsSTaxAddOns.Rows
                                         lAddOnTaxAmount = 0
-                                        lAddOnTaxPercentage = IIf(IsDBNull(objrow("Rate")), 0, objrow("Rate"))
+                                        lAddOnTaxPercentage = IIf(IsDBNull(objAddOnRow("Rate")), 0, objAddOnRow("Rate"))
                                         ' lTaxPercentage holds the add-on's exemption, not a rate.
-                                        lTaxPercentage = IIf(IsDBNull(objrow("Exemption")), 0, objrow("Exemption"))
+                                        lTaxPercentage = IIf(IsDBNull(objAddOnRow("Exemption")), 0, objAddOnRow("Exemption"))
                                         If lAddOnTaxPercentage > 0 Then
                                             ' Add-on share is taken out of the total tax in
                                             ' proportion to its rate, e.g. tax 10 at 10% with a 2%
@@ -171,14 +170,14 @@ Partial Public Class bChargeCalc
                                             End If
                                         End If
                                         If lAddOnTaxAmount > 0 Then
-                                            lTaxGlAcno = IIf(IsDBNull(objrow("GlAcNo")), 0, objrow("GlAcNo"))
+                                            lTaxGlAcno = IIf(IsDBNull(objAddOnRow("GlAcNo")), 0, objAddOnRow("GlAcNo"))
                                             lOutSTaxAddOnItems = lOutSTaxAddOnItems & _
                                                                 "AddOn Tax " & _
-                                                                 "^" & objrow("Descr") & _
+                                                                 "^" & objAddOnRow("Descr") & _
                                                                  "^" & lAddOnTaxAmount & _
                                                                  "|"
                                             lVoucherLogAddOns = lVoucherLogAddOns & _
-                                                                        objrow("TaxAddONItemCode") & _
+                                                                        objAddOnRow("TaxAddONItemCode") & _
                                                                         "^" & lbChargesSubPatternSTaxMst.STaxPatCode & _
                                                                         "^" & pChargesNo & _
                                                                         "^" & lAddOnTaxAmount & _

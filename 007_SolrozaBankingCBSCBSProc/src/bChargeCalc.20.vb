@@ -209,7 +209,7 @@ A:
                     vCustomerNumber = gCustomerID(mAcno)
                     ' Any one deposit of the same customer with an amount less part withdrawals
                     ' above TDBalanceForMinBal is enough to return True.
-                    rs = DBAcCmn.OpenDataTable("select " & dbHelper.GetFieldNames("accounts", "a") & " from depositmaster d,accounts a where a.acno = d.acno and (d.Depositamount - d.partwithdrawal)> " & bAccountTypeBr.TDBalanceForMinBal & " and a.customernumber = " & vCustomerNumber, rs, "", True)
+                    rs = DBAcCmn.OpenDataTable("select " & CBSData.dbHelper.GetFieldNames("accounts", "a") & " from depositmaster d,accounts a where a.acno = d.acno and (d.Depositamount - d.partwithdrawal)> " & bAccountTypeBr.TDBalanceForMinBal & " and a.customernumber = " & vCustomerNumber, rs, "", True)
                     ' Check Whether Any Entry Exists in DepositMaster where the balance is more than the 
                     ' Sufficient amount,
                     If rs.Rows.Count > 0 Then

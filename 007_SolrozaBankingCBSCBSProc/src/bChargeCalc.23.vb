@@ -101,7 +101,7 @@ Partial Public Class bChargeCalc
                 mCCODIntCal.UserEndDate = pEndDate
                 mCCODIntCal.CalcForUserDate = True
                 With mCCODIntCal
-                    drLoan = .sSetdataRowForAdvInt(CDate(FetchWorkingDate), gBranchCode(pAcno), gBranchCode(pAcno), GetDoubleValue(pAcno), GetDoubleValue(pAcno), ActiveStatus(pAcno), ActiveStatus(pAcno), False, False)
+                    drLoan = .sSetdataRowForAdvInt(CDate(FetchWorkingDate(gBranchCode(pAcno))), gBranchCode(pAcno), gBranchCode(pAcno), GetDoubleValue(pAcno), GetDoubleValue(pAcno), gAccountType(pAcno), gAccountType(pAcno), False, False)
                     .drLoan = drLoan
                 End With
                 mCCODIntCal.fFindLoanInt(pAcno)

@@ -6,7 +6,7 @@ Partial Public Class bChargeCalc
     ''' Returns 0 when no slab matches. Slab values are always read from the first row of pRsSlab.
     ''' </summary>
     Private Function FChGForAllWithdrawEntry(ByVal pAcNo As Double, ByVal pAmt As Decimal, ByVal pRsSlab As _
-     DataTable, ByVal pStartDt, ByVal pEndDt, ByVal pBaseType As Short, Optional ByVal _
+     DataTable, ByVal pStartDt As Object, ByVal pEndDt As Object, ByVal pBaseType As Short, Optional ByVal _
      pChgBaseType As Object = Nothing, Optional ByVal pBrGrade As Integer = Nothing, Optional ByVal pApplAmtType As _
      Integer = Nothing, Optional ByVal pPLAcNo As Double = Nothing, Optional ByVal pYearlyFolioEnt As _
      Integer = Nothing) As Decimal

@@ -514,13 +514,24 @@ Partial Public Class bChargeCalc
         Dim ltAcDetails As New DataTable
         Try
             objData = New dChargeCalc
-            lAvgBal = objData.GetAvgBalForAcKUCB(pAcno, pStartDate, pEndDate)
+            lAvgBal = objData.GetAvgBalForAcBRISAREL(pAcno, pStartDate, pEndDate)
 
             Return lAvgBal
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetAvgBalanceARS", gModuleName)
         Finally
             objData = Nothing
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Plain average of the account's closing balances between the two dates, from the data layer.
+    ''' </summary>
+    Public Function GetAvgBalForAcBRISAREL(ByVal pAcno As Double, ByVal pStartDate As Date, ByVal pEndDate As Date) As Double
+        Try
+            Return New dChargeCalc().GetAvgBalForAcBRISAREL(pAcno, pStartDate, pEndDate)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "GetAvgBalForAcBRISAREL", gModuleName)
         End Try
     End Function
 

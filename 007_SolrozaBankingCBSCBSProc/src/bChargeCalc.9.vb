@@ -140,7 +140,7 @@ Partial Public Class bChargeCalc
                 mCnt = mCnt + 1
             Next
             ' Except for MHC, a one-row table is used whatever its dates or bounds.
-            If (Configuration.ConfigurationManager.AppSettings("bankshortname") & "").ToUpper() = "MHC" Then
+            If (System.Configuration.ConfigurationManager.AppSettings("bankshortname") & "").ToUpper() = "MHC" Then
 
             Else
                 If RsSlab.Rows.Count = 1 Then

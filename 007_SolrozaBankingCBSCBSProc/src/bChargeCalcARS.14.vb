@@ -17,8 +17,6 @@ Partial Public Class bChargeCalcARS
 	Private mPassingLevel As Integer = - 1
     Public Function TrnChgForBaseTypeOnly(ByVal pAcNo As Double, ByVal pBranchCode As Integer, ByVal pSubPatNo As Object, ByVal pChargeNo As Integer, ByVal pBTCalcBasis As Object, ByVal pTrnDate As Object, ByRef pPLAcno As Double) As Decimal
 		Dim vBal As Decimal ''19 JU09
-		Dim vLedgData As CBSData.dLedger
-		Dim vLedgData1 As CBSData.dLedger
 		Dim vCalData As CBSData.dChargeCalc
 		Dim rsPatSubPatSlabs As DataTable
 		Dim rsPatSubTypeRule As DataTable

@@ -232,7 +232,7 @@ getdef:
         Try
             lintBranchCode = gBranchCode(mAcno)
             lstrCurr = gAcCurrency(mAcno)
-            lintAcTypeCount = gAcType(mAcno)
+            lintAcTypeCount = gAccountType(mAcno)
 
             If (objaccounttypebr.GetRecord(lintAcTypeCount, lintBranchCode, lstrCurr, True)) Then
                 If objaccounttypebr.CheckTDBalForChg Then

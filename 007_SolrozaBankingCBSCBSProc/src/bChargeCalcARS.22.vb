@@ -163,7 +163,6 @@ Partial Public Class bChargeCalcARS
     End Function
 
     Private Function ApplyChargesForTurnover(pBranchCode As Integer, pAcNo As Double, pCharges As Decimal, pPLAcNo As Double, Optional isForCommitment As Boolean = False) As Boolean
-        Dim GL As dorroVan
         Dim STQCG As Boolean
         Dim mVno As String = ""
         Dim mSNo As Integer = 0
@@ -173,7 +172,6 @@ Partial Public Class bChargeCalcARS
         Dim pExpenditure As Boolean
         Dim stOFPART1 As Decimal = 0
         Dim pOfficeHead As Integer
-        Dim dbGL As dorroVan
 
         Try
             pExpenditure = False
@@ -268,11 +266,11 @@ Partial Public Class bChargeCalcARS
                     For Each dR As DataRow In mRsLimit.Rows
                         ' Each pass overwrites mAmount, so in projection mode only the last
                         ' account's amount is returned, and nothing is posted.
-                        mAmount = dbC.GetCommitmentChargesKUCB(dR("Acno"), dR("ReviewDate"), dR("nextreviewdate"), NoOfLimitMultiple, 0, False, mPeriod, IIf(mMinDPForCalc = 1, True, False), True, ApplyDate)
+                        mAmount = dbC.GetCommitmentChargesBRISAREL(dR("Acno"), dR("ReviewDate"), dR("nextreviewdate"), NoOfLimitMultiple, 0, False, mPeriod, IIf(mMinDPForCalc = 1, True, False), True, ApplyDate)
                     Next
 
                 Else
-                    mAmount = dbC.GetCommitmentChargesKUCB(mAcno, FromDate, ToDate, NoOfLimitMultiple, 0, False, mPeriod, IIf(mMinDPForCalc = 1, True, False), False, ApplyDate)
+                    mAmount = dbC.GetCommitmentChargesBRISAREL(mAcno, FromDate, ToDate, NoOfLimitMultiple, 0, False, mPeriod, IIf(mMinDPForCalc = 1, True, False), False, ApplyDate)
 
                     If mAmount > 0 Then
                         If ApplyChargesForTurnover(gBranchCode(mAcno), mAcno, mAmount, ChgAcNo, True) = True Then

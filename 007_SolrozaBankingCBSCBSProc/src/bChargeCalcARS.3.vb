@@ -67,7 +67,7 @@ fExitHere:
                 ' the account type Me.Item returns for pAcNo, the charge number, and the branch
                 ' grade. Any mismatch falls through to a fresh fetch.
                 If Not rsPatNoMain Is Nothing AndAlso rsPatNoMain.Rows.Count > 0 Then
-                    If pAcNo > 0 AndAlso rsPatNoMain.Rows(0).Item("acType") = Me.Item(pAcNo) Then
+                    If pAcNo > 0 AndAlso rsPatNoMain.Rows(0).Item("acType") = Me.gAccountType(pAcNo) Then
                         If rsPatNoMain.Rows(0).Item("chargesNo") = pChargeNo AndAlso Val(rsPatNoMain.Rows(0).Item("branchgrade").ToString) = pBrGrade Then
                             rsPat = rsPatNoMain
                         End If

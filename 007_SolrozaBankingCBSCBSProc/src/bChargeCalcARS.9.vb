@@ -5,7 +5,7 @@ Imports Solroza.Banking.CBS.Enums
 Partial Public Class bChargeCalcARS
     Inherits BusinessCommon
 
-    Private Function FChGForFlat(ByVal pAcNo As Double, ByVal pRsSlab As DataTable, ByVal pStartDt, ByVal pEndDt) As Decimal
+    Private Function FChGForFlat(ByVal pAcNo As Double, ByVal pRsSlab As DataTable, ByVal pStartDt As Object, ByVal pEndDt As Object) As Decimal
         Dim rsSlab1 As DataRow
         Dim vCharge As Decimal
         Dim vNoOfBlock As Double
@@ -119,7 +119,7 @@ Partial Public Class bChargeCalcARS
     ''' SlabFrom to SlabTo range contains pAmt, or -1 when no row fits. The row order of the table
     ''' decides which slab wins.
     ''' </summary>
-    Private Function fFindSlabOnAmt(ByVal pAmt As Decimal, ByVal pEffTo, ByVal RsSlab As DataTable, Optional ByVal IsForFlatCharge As Boolean = True) As Short
+    Private Function fFindSlabOnAmt(ByVal pAmt As Decimal, ByVal pEffTo As Object, ByVal RsSlab As DataTable, Optional ByVal IsForFlatCharge As Boolean = True) As Short
         Dim i As Short = 1
         Dim fFound As Boolean = False
         Try
@@ -162,7 +162,7 @@ Partial Public Class bChargeCalcARS
     ''' Posts a debit voucher and a PL credit for each row of rsFinalOutPut. Nothing happens unless
     ''' PartyEffect is set.
     ''' </summary>
-    Private Sub ApplyCharge(ByVal pStDt, ByVal pEndDt, ByVal pStBrCode As Integer, ByVal pEndBrCode As Integer, Optional ByVal pCheckBalance As Boolean = False, Optional ByVal pGenerateSingleVoucherForPL As Boolean = False)
+    Private Sub ApplyCharge(ByVal pStDt As Object, ByVal pEndDt As Object, ByVal pStBrCode As Integer, ByVal pEndBrCode As Integer, Optional ByVal pCheckBalance As Boolean = False, Optional ByVal pGenerateSingleVoucherForPL As Boolean = False)
         Dim vRecCount As Integer
         Dim vBrCode As Integer
         Dim vCharge As Decimal

@@ -5,7 +5,6 @@ Imports System.Data.SqlClient
 Imports Microsoft.VisualBasic
 Imports Solroza.Banking.CBS.Enums
 Imports iCBSData.DataLayer
-Imports Solroza.Banking.CBS.Enums
 
 Partial Public Class bGuaranteeIssue
 	Inherits BusinessCommon
