@@ -144,7 +144,7 @@ Partial Public Class bCustomerDefaults
                     ' CType to the enum does not check membership. A fallback of 0, or any other
                     ' stored number, is accepted even when CustomerTypesEnum defines no member
                     ' with that value.
-                    CustomerBaseType = CType(IIf(IsDBNull(.Rows(103).Item(5)), 0, .Rows(103).Item(5)), EnumClass.CustomerTypesEnum)
+                    mvarCustomerBaseType = CType(IIf(IsDBNull(.Rows(103).Item(5)), 0, .Rows(103).Item(5)), EnumClass.CustomerTypesEnum)
                     AuthorityToOperate = CShort(IIf(IsDBNull(.Rows(104).Item(5)), 0, .Rows(104).Item(5)))
                     ReqdCapital = CDec(IIf(IsDBNull(.Rows(105).Item(5)), 0, .Rows(105).Item(5)))
                     TotalValueOfShares = CDec(IIf(IsDBNull(.Rows(106).Item(5)), 0, .Rows(106).Item(5)))

@@ -137,7 +137,7 @@ Partial Public Class bCustomerDefaults
                     StatementIndVis = IIf(IsDBNull(.Rows(100).Item(2)), 0, .Rows(100).Item(2))
                     StatementFrqVis = IIf(IsDBNull(.Rows(101).Item(2)), 0, .Rows(101).Item(2))
                     CorrEmailVis = IIf(IsDBNull(.Rows(102).Item(2)), 0, .Rows(102).Item(2))
-                    CustomerBaseTypeVis = IIf(IsDBNull(.Rows(103).Item(2)), 0, .Rows(103).Item(2))
+                    mvarCustomerBaseTypeVis = IIf(IsDBNull(.Rows(103).Item(2)), 0, .Rows(103).Item(2))
                     AuthorityToOperateVis = IIf(IsDBNull(.Rows(104).Item(2)), 0, .Rows(104).Item(2))
                     ReqdCapitalVis = IIf(IsDBNull(.Rows(105).Item(2)), 0, .Rows(105).Item(2))
                     TotalValueOfSharesVis = IIf(IsDBNull(.Rows(106).Item(2)), 0, .Rows(106).Item(2))

@@ -250,7 +250,7 @@ Public Class bCustomerFreez
             End If
             ' An authorised change is refused when the operator and the supervisor are the same
             ' user. This runs before FillRs, so nothing reaches the data layer.
-            If Me.Authorised = gnStatusAuthorised Then
+            If Me.Authorised = AuthorisedEnum.Authorised Then
                 If Me.OperatorId = Me.Supervisor Then
                     ' ErrorStr is never cleared here; messages build up across calls, each ending
                     ' in "|".

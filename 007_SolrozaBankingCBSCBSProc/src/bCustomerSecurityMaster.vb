@@ -16,6 +16,8 @@ Public Class bCustomerSecurityMaster
     '----------------------------------------------------------------------------------------
 
     Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bCustomerSecurityMaster"
+    ' Status a rejected entry gets (9, the code that marks rejected and deleted rows throughout).
+    Private Const RejectMode As Short = 9
 
 
     Private mvarCustNo As Integer

@@ -637,7 +637,7 @@ ExitFn:
             objBrnMst.GetRecord(pBrCode)
             intBrnGrade = objBrnMst.BranchGrade
 
-            InternalAcCode = gInternalAcCode(pdblAcNo)
+            InternalAcCode = gAccountType(pdblAcNo)
             ' If there is no guarantee control record for the type, the function exits and returns
             ' 0.
             If objGCtrl.GetRecord(pStrGuaranteeType, EnumClass.GetRecordConditionEnum.vbBySanctionAuthority, EnumClass.GetRecordReasonEnum.vbForCharge, Nothing) Then
@@ -701,7 +701,7 @@ ExitFn:
             objBrnMst.GetRecord(pBrCode)
             intBrnGrade = objBrnMst.BranchGrade
 
-            InternalAcCode = gInternalAcCode(pdblAcNo)
+            InternalAcCode = gAccountType(pdblAcNo)
             ' The sanction authority is taken from the first column of the first row of the
             ' control list. If the list is empty, the lookup below uses String.Empty and may exit
             ' with 0.

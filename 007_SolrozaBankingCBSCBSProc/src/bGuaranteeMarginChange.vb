@@ -306,7 +306,7 @@ Public Class bGuaranteeMarginChange
         Dim MsgString As String
         Try
             GetRecord = False 'Default Value
-            rsMain = objData.GetRecord(pAuto, MsgString)
+            rsMain = objData.GetRecord(CLng(pAuto), MsgString)
             If Not rsMain Is Nothing Then
                 If rsMain.Rows.Count > 0 Then
                     FillProperties()

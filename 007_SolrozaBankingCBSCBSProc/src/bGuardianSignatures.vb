@@ -17,6 +17,8 @@ Public Class bGuardianSignatures
     ''' Passed to LANVOVEXError so wrapped exceptions name this class.
     ''' </summary>
     Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bGuardianSignatures"
+    ' Error count of the last PassRejectRecord call, reset with ErrorStr.
+    Public TotalErr As Integer
 
 #End Region
 
