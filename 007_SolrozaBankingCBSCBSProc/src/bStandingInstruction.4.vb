@@ -552,7 +552,7 @@ Partial Public Class bStandingInstruction : Inherits BusinessCommon
                                 obj4.Amount = dr("CreationCharges")
                                 obj4.AcNo = dr("DebitAcno")
                                 obj4.BranchCode = dr("BranchCode")
-                                obj4.AcType = FetchAccountType(dr("DebitAcno"))
+                                obj4.AcType = gAccountType(dr("DebitAcno"))
                                 obj4.TrnType = TransFieldTypeEnum.TrnTypeCharges
                                 obj4.TrnDate = FetchWorkingDate(BranchCode)
                                 obj4.LedgerNumber = obj4.Accounts.Ledger
@@ -581,7 +581,7 @@ Partial Public Class bStandingInstruction : Inherits BusinessCommon
                                 obj4.Amount = dr("CreationCharges")
                                 obj4.AcNo = SIChgPLAcNo
                                 obj4.BranchCode = dr("BranchCode")
-                                obj4.AcType = FetchAccountType(SIChgPLAcNo)
+                                obj4.AcType = gAccountType(SIChgPLAcNo)
                                 obj4.LedgerNumber = obj4.Accounts.Ledger
                                 obj4.CrDr = TransactionNatureEnum.IsCredit
                                 obj4.Particulars = "SI Creation Charges Against SI No " & Code

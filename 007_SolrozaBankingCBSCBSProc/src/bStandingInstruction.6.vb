@@ -440,7 +440,7 @@ Partial Public Class bStandingInstruction
 
                                             '-- GL Pay order at the time of SI
 
-                                            If objDailyTransactions.AcType = GLPL Then
+                                            If objDailyTransactions.AcType = AccountTypeEnum.GLPL Then
                                                 If objDailyTransactions.Accounts.GLPL.AccountNature = GLAccountNatureEnum.PayOrder Then
                                                     '-- Remitter - Account to be credited has two accounts entries in Daily transaction table.
                                                     '-- Two entries in Daily transaction Table known as - Self entry and Pay Order account entry

@@ -421,7 +421,7 @@ Public Class bTDSExemption
 
             rsTDSExemption = objDTDSExemption.GetRecord(CustomerNumber)
 
-            If objBCustomer.IsValidCustomer(CustomerNumber, CustomerOpStatus.CUSTSTATUSOPERATIVE) Then
+            If objBCustomer.IsValidCustomer(CustomerNumber, CustomerOpStatus.CUSTSTATUSOPERATIVE, Nothing, False, False) Then
                 If objDAccounts.GetListofATnBTForCustomer(CustomerNumber, New Object() {6}).Rows.Count = 0 Then
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0196") & "|"
                     IsValidForExemption = False

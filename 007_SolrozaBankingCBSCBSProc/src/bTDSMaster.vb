@@ -1530,9 +1530,9 @@ ProcExit:
                 ' Bank cheque payments post as cash with CreditByBCP. Other modes post as transfer
                 ' with CreditByLocalClearing and have no debit leg in this method.
                 If pIsPayByBCPO Then
-                    .TrnType = TrnTypeCash
+                    .TrnType = TransactionTypeEnum.CashTrans
                 Else
-                    .TrnType = TrnTypeTransfer
+                    .TrnType = TransactionTypeEnum.TransferTrans
                 End If
 
                 .TrnProcessType = TransProcessEnum.AutoTransaction
@@ -1747,7 +1747,7 @@ DepWiseReversal:
                 ' Reversal vouchers are dated on ReversalDate, not on the working date, and are
                 ' inserted already authorised.
                 .TrnDate = Me.ReversalDate
-                .TrnType = TrnTypeCash  '3
+                .TrnType = TransactionTypeEnum.CashTrans  '3
                 .BranchCode = Me.BranchCode
                 .Amount = Me.TDSAmount
                 .Authorised = 1
@@ -1789,7 +1789,7 @@ DepWiseReversal:
                         .Supervisor = Me.ReversalSupervisor
                         .Particulars = String.Format(GetBusinessMessage(BusinessResource.CommonResource2, "Msg0190"), CStr(pMagneticAc), CStr(objRsDepMast.DepositNumber))
                         .TrnDate = Me.ReversalDate
-                        .TrnType = TrnTypeCash
+                        .TrnType = TransactionTypeEnum.CashTrans
                         .DenominationFlag = 0
                         .Authorised = 1
                         .TrnProcessType = TransProcessEnum.AutoTransaction  '5
@@ -1913,7 +1913,7 @@ ProcExit:
                     .CurrencyCode = Me.CurrencyCode
                     .TrnDate = pWorkingDate
                     .ValueDate = pWorkingDate
-                    .TrnType = TrnTypeCash
+                    .TrnType = TransactionTypeEnum.CashTrans
                     .VoucherTakenFrom = ModuleTypesEnum.TDB
                     .VoucherType = VoucherTypesEnum.TDSDiffVch
                     .BranchCode = Me.BranchCode
@@ -1969,7 +1969,7 @@ ProcExit:
                     .Amount = pCurTDSAmt
                     .TrnDate = pWorkingDate
                     .ValueDate = pWorkingDate
-                    .TrnType = TrnTypeCash
+                    .TrnType = TransactionTypeEnum.CashTrans
                     .VoucherTakenFrom = ModuleTypesEnum.TDB
                     .VoucherType = VoucherTypesEnum.TDSDiffVch
                     .BranchCode = Me.BranchCode
@@ -2173,7 +2173,7 @@ ProcExit:
                     .Amount = Math.Abs(pCurTDSAmt)
                     .TrnDate = pWorkingDate
                     .ValueDate = pWorkingDate
-                    .TrnType = TrnTypeCash
+                    .TrnType = TransactionTypeEnum.CashTrans
                     .VoucherTakenFrom = ModuleTypesEnum.TDB
                     .VoucherType = VoucherTypesEnum.TDSDiffVch
                     .BranchCode = Me.BranchCode
@@ -2216,7 +2216,7 @@ ProcExit:
                     .Amount = Math.Abs(pCurTDSAmt)
                     .TrnDate = pWorkingDate
                     .ValueDate = pWorkingDate
-                    .TrnType = TrnTypeCash
+                    .TrnType = TransactionTypeEnum.CashTrans
                     .VoucherTakenFrom = ModuleTypesEnum.TDB
                     .VoucherType = VoucherTypesEnum.TDSDiffVch
                     .BranchCode = Me.BranchCode
