@@ -259,7 +259,7 @@ Partial Public Class BusinessCommon
 
                 ' Both branch arguments and both balance-date arguments come from the same account
                 ' for the same reason.
-                drloan = .sSetdataRowForLoanInt(dtWorkingDate, gBranchCode(dblAcno), gBranchCode(dblAcno), GetDoubleValue(dblAcno), GetDoubleValue(dblAcno), EffectiveBalanceDate(dblAcno), EffectiveBalanceDate(dblAcno), False, False, 1, False)
+                drloan = .sSetdataRowForLoanInt(dtWorkingDate, gBranchCode(dblAcno), gBranchCode(dblAcno), GetDoubleValue(dblAcno), GetDoubleValue(dblAcno), gAccountType(dblAcno), gAccountType(dblAcno), False, False, 1, False)
 
                 .drLoan = drloan
                 Call .fFindLoanInt(dblAcno, False)

@@ -697,7 +697,7 @@ Public Class bPDCTransaction
                         mvarLoanRecInterest = 0
                         mvarLoanRecCharges = 0
                         mvarLoanRecPenal = 0
-                        setLoanRecValues(AcNo, objPDCDet.Amount, gAcType(AcNo))
+                        setLoanRecValues(AcNo, objPDCDet.Amount, gAccountType(AcNo))
 
                         .LoanRecPrinciple = Me.mvarLoanRecPrinciple
                         .LoanRecInterest = Me.mvarLoanRecInterest

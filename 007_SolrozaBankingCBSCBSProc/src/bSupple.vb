@@ -196,7 +196,7 @@ Public Class bSupple
             'Insert 
             With objDaily
                 .InitTrn()
-                .FriTransIndicator = FriTransIndSupple
+                .FriTransIndicator = FriTransIndicatorEnum.FriTransIndicator_SuppVchr
                 .AcNo = AcNo
                 .AcType = Me(AcNo)
                 .BranchCode = BranchCode
@@ -214,7 +214,7 @@ Public Class bSupple
                 .OperatorID = UserId
                 ' Entries go in already authorised, with the entry node and user also recorded as
                 ' authoriser and supervisor.
-                .Authorised = TrnAuthorizedV
+                .Authorised = TrnAuthorisedEnum.Authorised
                 .AuthorisationNode = NodeID
                 .AuthorisationTime = Now()
                 .Supervisor = UserId

@@ -273,11 +273,11 @@ Public Class bTrnAdvanceDetails
                 Exit Sub
             End If
 
-            If rsAcType.GetRecord(AcType(objDaily.AcNo), mCurrencyCode) = False Then Exit Sub
+            If rsAcType.GetRecord(gAccountType(objDaily.AcNo), mCurrencyCode) = False Then Exit Sub
 
             BaseType = rsAcType.BaseType
 
-            If rsAcTypeBr.GetRecord(AcType(objDaily.AcNo), mBranchCode, mCurrencyCode, True) Then
+            If rsAcTypeBr.GetRecord(gAccountType(objDaily.AcNo), mBranchCode, mCurrencyCode, True) Then
                 If rsAcTypeBr.ReceivedCPI Then
                 Else
                     Exit Sub
@@ -435,7 +435,7 @@ Public Class bTrnAdvanceDetails
             ' TrnType.
             If objActypeBr.CreatePartyVoucher Then
                 With objTrn
-                    .AcType = AcType(objAcMAster.Acno)
+                    .AcType = gAccountType(objAcMAster.Acno)
                     .CrDr = TransactionNatureEnum.Debit
                     .TrnType = TrnTypesEnum.Transfer
                     .AcNo = objAcMAster.Acno
@@ -457,7 +457,7 @@ Public Class bTrnAdvanceDetails
                     .CrDr = bCrDr
                     .TrnType = bTrnType
                     .AcNo = tAccount
-                    .AcType = AcType(tAccount)
+                    .AcType = gAccountType(tAccount)
                     .Particulars = objAcMAster.Acno & " " & Particulars
                     .Supervisor = mOperator
                     .Authorised = True
@@ -473,7 +473,7 @@ Public Class bTrnAdvanceDetails
                             ' part of 150 gives a GL entry of 150 and a caller entry of 850.
                             If objDaily.Amount = Amount Then
                                 .AcNo = objGlPl.AcNo
-                                .AcType = AcType(objGlPl.AcNo)
+                                .AcType = gAccountType(objGlPl.AcNo)
                             Else
                                 If gBaseType(objDaily.AcNo) = BaseTypeEnum.Loans_and_Advances Then
                                     'NA
@@ -490,7 +490,7 @@ Public Class bTrnAdvanceDetails
                 ' Extra entry on the party account, posted with the same CrDr as the GL side.
                 If objActypeBr.ReceivableEntry Then
                     With objTrn
-                        .AcType = AcType(objAcMAster.Acno)
+                        .AcType = gAccountType(objAcMAster.Acno)
                         .CrDr = bCrDr
                         .TrnType = TrnTypesEnum.NewLoanLedgerfees
                         .AcNo = objAcMAster.Acno
