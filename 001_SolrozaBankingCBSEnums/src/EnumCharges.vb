@@ -159,6 +159,8 @@ Public Class EnumCharges
         ''' then compare equal.
         ''' </summary>
         chgGroupTransfer = 9050
+        IssueofBCShare = 9051
+        CardIssueCharges = 9052
 
     End Enum
 

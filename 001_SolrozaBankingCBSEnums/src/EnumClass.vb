@@ -262,6 +262,10 @@ Public Class EnumClass
         Decree
         NPA
         PartDormant
+        Transfered
+        asMatured
+        asPartialFreezed
+        asTransactionStopped
     End Enum
 
     Public Enum AccountTypeEnum
@@ -721,6 +725,7 @@ Public Class EnumClass
 
     Public Enum AuthorityToOperateEnum
         Others
+        NPA
     End Enum
 
     Public Enum AuthorizationEnum
@@ -1107,6 +1112,28 @@ Public Class EnumClass
         Bank_ZoneOffice
         Cooperative_Specified_Bank
         Deposit_Taking_Banking
+        INDUS
+        NCC
+        PRIDAVIO
+        BSR
+        SELTATRO
+        FC
+        Mumbai
+        SelsavoCBS
+        PunjabIndia
+        enICICI
+        TransferSuspenceAC
+        Multi_State_HO
+        Multi_State_HO_Cooperative
+        Non_Scheduled_UCB
+        Single_State_HO
+        Single_State_HO_Cooperative
+        Bralerix
+        BralerixCity
+        ChalDeposit
+        Extension_Counter
+        ID_BANK_NORTH_EAST_SMALL_FINANCE
+        ID_BANK_PACKS
     End Enum
 
     Public Enum BankNatureLDB
@@ -1308,6 +1335,11 @@ Public Class EnumClass
         btGlobal
         btOperative
         btTermDeposit
+        btOverDraftLoans
+        btCustomer
+        btExternalLoans
+        enuLiabilityBase
+        Guarantee
     End Enum
 
     Public Enum BCPOStatusEnum
@@ -1508,6 +1540,7 @@ Public Class EnumClass
         BoolTrue
         YES
         NO
+        TRUE_FROM_USER
     End Enum
 
     Public Enum BorrowerAcEnum
@@ -1588,8 +1621,49 @@ Public Class EnumClass
         WithOutStaffandSC
     End Enum
 
+    Public Enum eAccountNature
+        ccCashGLPL = 1
+        ccTreasuryGLPL = 2
+        ccCoinGLPL = 3
+        ccOtherLiability = 4
+        ccTellerType = 5
+        ccBranchTransactionGLPL = 6
+        ccDraftsGLPL = 7
+        ccDraftsCancelledGLPL = 8
+        ccPayOrdersGLPL = 9
+        ccGovtGLPL = 10
+        ccUtilityGLPL = 11
+        ccPurseFunds = 12
+        ccDeficit = 13
+    End Enum
+
     Public Enum enProductIntegration
         IBS
+    End Enum
+
+    Public Enum eReceiptPayment
+        AcToAcReceipt = 1
+        AcToAcPayment = 2
+        AckReceipt = 5
+        AckPayment = 8
+        IntraTellerPayment = 12
+        IntraTellerReceipt = 13
+        LoanRecovery = 24
+        LoanDisbur = 25
+        LoanPayment = 26
+        ClgReceiptOld = 27
+        ClgReceiptNew = 28
+        ClgOthBranchPayment = 29
+        ClgOthBranchReceiptNew = 30
+        ClgOthBranchReturn = 31
+        DiscAddAcReceipt = 32
+        DiscAddCashReceipt = 33
+        DiscAddDDReceipt = 34
+        FalseReceipt = 35
+        SalaryPayment = 36
+        MivinixCashCharges = 37
+        IntraTellerReversalTeller1 = 38
+        IntraTellerReversalTeller2 = 39
     End Enum
 
     Public Enum Priority
@@ -1790,6 +1864,9 @@ Public Class EnumClass
         AccountBalance
         Limit
         TotalLoanAmt
+        atDeposit
+        atBalOrDeposit
+        atCalculatedComm
     End Enum
 
     Public Enum ChgCalBaseTypeEnum
@@ -2043,6 +2120,9 @@ Public Class EnumClass
         IsReadyToPost
         Process_Ready
         Process_UnClear
+        eCreditTrueClearingAfterRelease
+        RejectBalnceAddtoMaxcredit
+        LockPassLaterAddtoMaxcredit
     End Enum
 
     Public Enum ClearingTakenFromEnum
@@ -2193,6 +2273,8 @@ Public Class EnumClass
         Trust
         HNI
         Society
+        Minor
+        StaffAccount
     End Enum
 
     Public Enum DailyDailyTransAuthorizationEnum
@@ -2208,6 +2290,7 @@ Public Class EnumClass
         ddsVouGenConfirm
         ddsAlterConfirm
         ddsCommCalConfirm
+        SAVED
     End Enum
 
     Public Enum DailyTrnTypeEnum
@@ -2846,6 +2929,7 @@ Public Class EnumClass
 
     Public Enum EnumProcessOver
         Completed
+        ProcessOver_No
     End Enum
 
     Public Enum enumProducts
@@ -2906,6 +2990,8 @@ Public Class EnumClass
         Deposits
         TransferCr
         Int7Effect
+        Withdrawal
+        LockerTrn
     End Enum
 
     Public Enum EnumTransProcess
@@ -3155,11 +3241,13 @@ Public Class EnumClass
         Authorised
         Modified
         New_
+        GetRecord
     End Enum
 
     Public Enum GLAccountNatureEnum
         Liability
         Transit
+        PayOrder
     End Enum
 
     Public Enum GLPLAccountNatureEnum
@@ -3947,6 +4035,10 @@ Public Class EnumClass
         InterBranchHoTrf
         CorporateNetClub
         NetBanking
+        Agent
+        eOCSIICPayment
+        mtNegotiatedInstruments
+        mtNewDeposits
     End Enum
 
     Public Enum myListOptions
@@ -4171,6 +4263,8 @@ Public Class EnumClass
         Yes
         Allowed
         No_Posting
+        HOPostingAllowed
+        BranchPostingNotAllowed
     End Enum
 
     Public Enum PrintInstrumentEnum
@@ -5468,6 +5562,15 @@ Public Class EnumClass
         Debit_Clearing
         Debit_Transfer
         Virtual
+        dtChargesDebit
+        dtChargesCredit
+        Reversal_Credit
+        Reversal_Debit
+        Refund_Credit
+        Refund_Debit
+        NotDefined
+        Lien_Debit
+        Lien_Credit
     End Enum
 
     Public Enum TransactionPassRejectEnum
@@ -5508,6 +5611,9 @@ Public Class EnumClass
         TransactionLoanScheduleChequeDeposit
         LoanRecoveryThroughTransfer
         Returned_At_Clearing
+        All
+        AllDebit
+        Loan
     End Enum
 
     Public Enum TransactionTypeEnum
@@ -5938,6 +6044,11 @@ Public Class EnumClass
         MakeClear
         InitTrans
         ReverseVch
+        BackOffice
+        ChargeCalculation
+        Holiday
+        tsCashAuthorisation
+        tsRestore
     End Enum
 
     Public Enum TransStatus
@@ -6998,6 +7109,31 @@ Public Class EnumClass
         iVT_ReleaseVoucher
         InterBranchAccounting
         Paid_Loan
+        BatchIntTran_A
+        PartWithdrawal_A
+        DepositCreation_A
+        DepositLoanCreation_A
+        Maturity_A
+        IntUpdationBatchSelCusVchr_A
+        SafiBatchTrnVchr_A
+        Prefex_A
+        ClearingInstrument
+        ClearingInstChq
+        ChequeDischarge
+        ReverseCurrency
+        CloseTransaction
+        DepositComm
+        TermDepositPremOrMaturing
+        Withdrawal
+        enuPL_ChargesVoucher
+        Cash_Debit_Voucher
+        Chest_Clearing_Deposit_Voucher
+        Clg_Debit_Voucher_Return
+        Deposits
+        IDBI_ReferenceCode
+        LoanPayment
+        MOF_Clg_Debit_Voucher
+        MOF_Debit_Voucher
     End Enum
 
     Public Enum WanConnectionEnum
@@ -7047,6 +7183,7 @@ Public Class EnumClass
         Cash = 1
         Clearing = 2
         Transfer = 3
+        ChargeTrn
     End Enum
 
     Public Enum EnumLoanBaseType
@@ -7556,9 +7693,17 @@ Public Class EnumClass
         CHN
     End Enum
 
-    Public Enum enumBaseType
+    Public Enum enumBaseType As Short
         BasePOD
         BaseTermDeposit
+        bCashcertificate
+        bCurrent
+        bOtherdeposit
+        bPL
+        bSBcd
+        bSuraksha
+        bTermloan
+        dorroVan
     End Enum
 
     Public Enum TransType

@@ -343,7 +343,7 @@ Partial Public Class bAccounts
 
                     Case EnumBaseType.bSBcd, _
                        EnumBaseType.bCurrent, _
-                       EnumBaseType.bTermDeposit, _
+                       EnumBaseType.BaseTermDeposit, _
                        EnumBaseType.bTermloan, EnumBaseType.bSuraksha
                         ' CheckRenewals must be copied before GetRecord so that the load sees it.
                         AccountMaster = New bAccountMaster
@@ -367,7 +367,7 @@ Partial Public Class bAccounts
                             ' Missing loan details count as an error only after opening is
                             ' complete. During opening the account still loads without them.
                             If LoanDetails.GetRecord(AcnoID) = False Then
-                                If mvarProcessOver = EnumProcessOver.ProcessOver_Yes Then
+                                If mvarProcessOver = EnumProcessOver.Completed Then
                                     GetRecord = False
                                     ErrorStr = GetBusinessMessage(AccountResource, "Msg0005")
                                     GoTo TerminateScript

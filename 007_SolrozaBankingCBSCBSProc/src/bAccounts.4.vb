@@ -188,7 +188,7 @@ Partial Public Class bAccounts
                 ' advances. Every other customer type jumps straight to the end and still
                 ' returns True.
                 Select Case lCustomerBaseType
-                    Case CustomerBaseTypes.Indivisual, CustomerBaseTypes.StaffAccount, CustomerBaseTypes.Minor
+                    Case CustomerTypesEnum.Individual, CustomerTypesEnum.StaffAccount, CustomerTypesEnum.Minor
                         'OK pass thru this loop
                     Case Else
                         'not eligible for A.O.S.
@@ -287,7 +287,7 @@ NotEligibleForAOS:
                 GetNextScreenToProcess()
 
                 Select Case GetCustomerBaseType(CustomerNumber)
-                    Case CustomerBaseTypes.Indivisual, CustomerBaseTypes.StaffAccount, CustomerBaseTypes.Minor
+                    Case CustomerTypesEnum.Individual, CustomerTypesEnum.StaffAccount, CustomerTypesEnum.Minor
                         'OK pass thru this loop
                     Case Else
                         'not eligible for A.O.S.

@@ -818,11 +818,11 @@ Public Class bBankCreditLine
             If GetRecord(lgAuto) Then
                 If intPassRej = TransactionPassRejectEnum.Reject Then
                     If Authorised = 1 Then
-                        Authorised = BooleanValues.FalseValue
+                        Authorised = BooleanEnum.BooleanFalse
                         Supervisor = lgSpr
                         Status = BankCrLineStatusEnum.TransactionDeleted
                     ElseIf Authorised = 2 Then
-                        Authorised = BooleanValues.FalseValue
+                        Authorised = BooleanEnum.BooleanFalse
                         CorrectionSpr = lgSpr
 
                         mybChangeHistory = New dChangeHistory
@@ -830,13 +830,13 @@ Public Class bBankCreditLine
                         ' change history and only then marks the batch. If the restore fails,
                         ' the batch is left unchanged and False is returned.
                         If UpdateBankCreditLineOldValuesByRejection(iCorrectionBatchID, lgAuto, BranchID) Then
-                            PassRejectCreditLine = mybChangeHistory.UpdateCorrectionBatch(iCorrectionBatchID, BranchID, lgSpr, "", BooleanValues.FalseValue)
+                            PassRejectCreditLine = mybChangeHistory.UpdateCorrectionBatch(iCorrectionBatchID, BranchID, lgSpr, "", BooleanEnum.BooleanFalse)
                         End If
 
                     End If
                 ElseIf intPassRej = TransactionPassRejectEnum.Pass Then
                     If Authorised = 1 Then
-                        Authorised = BooleanValues.FalseValue
+                        Authorised = BooleanEnum.BooleanFalse
                         ' The operator who entered the line cannot pass it. The message is
                         ' appended to ErrorStr with a "|" separator and False is returned.
                         If Operator1 = lgSpr Then
@@ -846,7 +846,7 @@ Public Class bBankCreditLine
                         End If
                         Supervisor = lgSpr
                     ElseIf Authorised = 2 Then
-                        Authorised = BooleanValues.FalseValue
+                        Authorised = BooleanEnum.BooleanFalse
                         ' Likewise, the operator who made the correction cannot pass it.
                         If CorrectionOpr = lgSpr Then
                             ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0031") & "|"
@@ -855,7 +855,7 @@ Public Class bBankCreditLine
                         End If
                         CorrectionSpr = lgSpr
 
-                        PassRejectCreditLine = mybChangeHistory.UpdateCorrectionBatch(iCorrectionBatchID, BranchID, lgSpr, "", BooleanValues.FalseValue)
+                        PassRejectCreditLine = mybChangeHistory.UpdateCorrectionBatch(iCorrectionBatchID, BranchID, lgSpr, "", BooleanEnum.BooleanFalse)
                     End If
                 End If
             End If
@@ -1231,7 +1231,7 @@ Public Class bBankCreditLine
                 End If
 
                 If myDb.InsertUpdateRecord(rsMain) Then
-                    UpdateBankCreditLineOldValuesByRejection = BooleanValues.TrueValue
+                    UpdateBankCreditLineOldValuesByRejection = BooleanEnum.TrueValue
                 End If
             End If
 

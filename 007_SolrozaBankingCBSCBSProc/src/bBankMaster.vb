@@ -221,7 +221,7 @@ Public Class bBankMaster
 			' RecordChanges must run before FillRs, because it compares the values still in rsMain
 			' with the properties. After FillRs the row already holds the new values and no change
 			' would be logged.
-			If AddEdit = EnumClass.AcAddEditEnum.[Edit] Then
+			If AddEdit = EnumClass.AcAddEditEnum.Modify Then
 				RecordChanges()
 			End If
 			FillRs()

@@ -305,7 +305,7 @@ Public Class bBranchDayEnd
             If IsNothing(pBranchCode) Then
                 dTrialBalance.blnBalanceBeforePLInit = blnBalanceBeforePLInit
                 dTrialBalance.bTrialBalForAllBranches = bTrialBalForAllBranches
-                If GetBankNature() = eBankNature.Extension_Counter Then
+                If GetBankNature() = BankNatureEnum.Extension_Counter Then
                     dTrialBalance.bInclExtensionCounter = bInclExtensionCounter
 
                 End If

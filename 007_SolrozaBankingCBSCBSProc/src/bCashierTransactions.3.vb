@@ -178,7 +178,7 @@ Partial Public Class bCashierTransactions
 						End If
 					End If
 
-					If MyDailyTrn.VoucherType = eVoucherTypes.Cash_Debit_Voucher Or (MyDailyTrn.VoucherType = eVoucherTypes.MOF_Debit_Voucher And OptionId = eReceiptPayment.AcToAcReceipt) Or (MyDailyTrn.VoucherType = eVoucherTypes.MOF_Clg_Debit_Voucher And OptionId = eReceiptPayment.AcToAcReceipt) Or (MyDailyTrn.VoucherType = eVoucherTypes.Chest_Clearing_Deposit_Voucher And OptionId = eReceiptPayment.AcToAcReceipt) Then
+					If MyDailyTrn.VoucherType = VoucherTypesEnum.Cash_Debit_Voucher Or (MyDailyTrn.VoucherType = VoucherTypesEnum.MOF_Debit_Voucher And OptionId = eReceiptPayment.AcToAcReceipt) Or (MyDailyTrn.VoucherType = VoucherTypesEnum.MOF_Clg_Debit_Voucher And OptionId = eReceiptPayment.AcToAcReceipt) Or (MyDailyTrn.VoucherType = VoucherTypesEnum.Chest_Clearing_Deposit_Voucher And OptionId = eReceiptPayment.AcToAcReceipt) Then
 						Authorised = Authorization.Authorized
 						blnCanUpdate = GenerateTransEntries_SP()
 						objDCashSP = Nothing
@@ -213,14 +213,14 @@ TranEntry:
 				' -----------------------------------
 				If (OptionId = eReceiptPayment.AckPayment AndAlso New Solroza.Banking.CBS.CBSData.dBankParameters().IsTellerGlEntryReq = False) And TellerToTellerAckReq() Then
 					Authorised = Authorization.Authorized       ' Autho at the time of trn entry
-				ElseIf (GetBankNature() = eBanks_Type.Non_Scheduled_UCB OrElse GetBankNature() = eBanks_Type.Multi_State_HO OrElse GetBankNature() = eBanks_Type.Single_State_HO OrElse GetBankNature() = eBanks_Type.Single_State_HO_Cooperative OrElse TellerToTellerAckReq()) And (OptionId = eReceiptPayment.AckPayment Or OptionId = eReceiptPayment.AckReceipt Or (OptionId = eReceiptPayment.IntraTellerPayment Or OptionId = eReceiptPayment.IntraTellerReceipt) And blnFromTellerToHC) Then
-				ElseIf GetBankNature() = eBanks_Type.Multi_State_HO_Cooperative AndAlso ((OptionId = eReceiptPayment.IntraTellerPayment Or OptionId = eReceiptPayment.IntraTellerReceipt) And blnFromTellerToHC) Then
+				ElseIf (GetBankNature() = BankNatureEnum.Non_Scheduled_UCB OrElse GetBankNature() = BankNatureEnum.Multi_State_HO OrElse GetBankNature() = BankNatureEnum.Single_State_HO OrElse GetBankNature() = BankNatureEnum.Single_State_HO_Cooperative OrElse TellerToTellerAckReq()) And (OptionId = eReceiptPayment.AckPayment Or OptionId = eReceiptPayment.AckReceipt Or (OptionId = eReceiptPayment.IntraTellerPayment Or OptionId = eReceiptPayment.IntraTellerReceipt) And blnFromTellerToHC) Then
+				ElseIf GetBankNature() = BankNatureEnum.Multi_State_HO_Cooperative AndAlso ((OptionId = eReceiptPayment.IntraTellerPayment Or OptionId = eReceiptPayment.IntraTellerReceipt) And blnFromTellerToHC) Then
 				Else
 					If OptionId = eReceiptPayment.MivinixCashCharges Or OptionId = eReceiptPayment.AckPayment Or OptionId = eReceiptPayment.AckReceipt Or OptionId = eReceiptPayment.DiscAddDDReceipt Or OptionId = eReceiptPayment.SalaryPayment Or (OptionId = eReceiptPayment.IntraTellerPayment Or OptionId = eReceiptPayment.IntraTellerReceipt) Or OptionId = eReceiptPayment.ClgOthBranchPayment Or OptionId = eReceiptPayment.ClgOthBranchReturn Or OptionId = eReceiptPayment.FalseReceipt Then
 						Authorised = Authorization.Authorized       ' Autho at the time of trn entry
 					End If
 				End If
-				If MyDailyTrn.VoucherType <> eVoucherTypes.Clg_Debit_Voucher_Return AndAlso (OptionId = eReceiptPayment.AcToAcReceipt Or OptionId = eReceiptPayment.AcToAcPayment Or OptionId = eReceiptPayment.AckPayment Or OptionId = eReceiptPayment.AckReceipt Or OptionId = eReceiptPayment.IntraTellerReversalTeller1 Or OptionId = eReceiptPayment.IntraTellerReversalTeller2 Or OptionId = eReceiptPayment.ClgReceiptNew Or OptionId = eReceiptPayment.ClgOthBranchReceiptNew) AndAlso Not DivertForAutho Then
+				If MyDailyTrn.VoucherType <> VoucherTypesEnum.Clg_Debit_Voucher_Return AndAlso (OptionId = eReceiptPayment.AcToAcReceipt Or OptionId = eReceiptPayment.AcToAcPayment Or OptionId = eReceiptPayment.AckPayment Or OptionId = eReceiptPayment.AckReceipt Or OptionId = eReceiptPayment.IntraTellerReversalTeller1 Or OptionId = eReceiptPayment.IntraTellerReversalTeller2 Or OptionId = eReceiptPayment.ClgReceiptNew Or OptionId = eReceiptPayment.ClgOthBranchReceiptNew) AndAlso Not DivertForAutho Then
 					Authorised = Authorization.Authorized
 				End If
 			End If
@@ -230,9 +230,9 @@ TranEntry:
 			Dim objDior As Short
 			objDior = OptionId
 			If objDior = eReceiptPayment.MivinixCashCharges Then
-				If mvarCrDr = eCrDr_Type.Clearing_Credit Then
+				If mvarCrDr = TransactionNatureEnum.Clearing_Credit Then
 					OptionId = eReceiptPayment.AcToAcReceipt
-				ElseIf mvarCrDr = eCrDr_Type.Cash_Debit Then
+				ElseIf mvarCrDr = TransactionNatureEnum.Cash_Debit Then
 					OptionId = eReceiptPayment.AcToAcPayment
 				End If
 			End If
@@ -276,9 +276,9 @@ TranEntry:
 						' so the drawer is only moved when the entry is later authorised.
 						If (OptionId = eReceiptPayment.AckPayment AndAlso New Solroza.Banking.CBS.CBSData.dBankParameters().IsTellerGlEntryReq = False) And TellerToTellerAckReq() Then
 							blnCanUpdate = UpdateCashier()
-						ElseIf (GetBankNature() = eBanks_Type.Non_Scheduled_UCB OrElse GetBankNature() = eBanks_Type.Multi_State_HO OrElse GetBankNature() = eBanks_Type.Single_State_HO OrElse GetBankNature() = eBanks_Type.Single_State_HO_Cooperative OrElse TellerToTellerAckReq()) And (OptionId = eReceiptPayment.AckPayment Or ((OptionId = eReceiptPayment.IntraTellerReceipt) And blnFromTellerToHC)) Then
+						ElseIf (GetBankNature() = BankNatureEnum.Non_Scheduled_UCB OrElse GetBankNature() = BankNatureEnum.Multi_State_HO OrElse GetBankNature() = BankNatureEnum.Single_State_HO OrElse GetBankNature() = BankNatureEnum.Single_State_HO_Cooperative OrElse TellerToTellerAckReq()) And (OptionId = eReceiptPayment.AckPayment Or ((OptionId = eReceiptPayment.IntraTellerReceipt) And blnFromTellerToHC)) Then
 							blnCanUpdate = True
-						ElseIf GetBankNature() = eBanks_Type.Multi_State_HO_Cooperative And (OptionId = eReceiptPayment.IntraTellerReceipt) And blnFromTellerToHC Then
+						ElseIf GetBankNature() = BankNatureEnum.Multi_State_HO_Cooperative And (OptionId = eReceiptPayment.IntraTellerReceipt) And blnFromTellerToHC Then
 							blnCanUpdate = True
 						Else
 							blnCanUpdate = UpdateCashier()
@@ -305,7 +305,7 @@ TranEntry:
 						' Rejecting an AckPayment in these bank natures reverses the vault side
 						' through a vault Cash_Debit_Reversal instead of changing the teller
 						' drawer.
-						If OptionId = eReceiptPayment.AckPayment And (GetBankNature() = eBanks_Type.Non_Scheduled_UCB OrElse GetBankNature() = eBanks_Type.Multi_State_HO OrElse GetBankNature() = eBanks_Type.Single_State_HO OrElse GetBankNature() = eBanks_Type.Single_State_HO_Cooperative) And blnReject Then
+						If OptionId = eReceiptPayment.AckPayment And (GetBankNature() = BankNatureEnum.Non_Scheduled_UCB OrElse GetBankNature() = BankNatureEnum.Multi_State_HO OrElse GetBankNature() = BankNatureEnum.Single_State_HO OrElse GetBankNature() = BankNatureEnum.Single_State_HO_Cooperative) And blnReject Then
 
 							Dim objVault As New bVaultTransactions
 							If objVault.GetRecordByScrollID(ScrollID, CDate(TrnDate)) Then
@@ -345,7 +345,7 @@ TranEntry:
 				' mvarToCashierNo is cleared first, so the nested call does not post a third leg.
 				If UpdateMode = DataUpdateEnum.Insert Then
 					If mvarToCashierNo > 0 Then
-						If (OptionId = eReceiptPayment.IntraTellerPayment And CrDr = eCrDr_Type.Cash_Debit) Or (OptionId = eReceiptPayment.IntraTellerReceipt And CrDr = eCrDr_Type.Clearing_Credit) Then
+						If (OptionId = eReceiptPayment.IntraTellerPayment And CrDr = TransactionNatureEnum.Cash_Debit) Or (OptionId = eReceiptPayment.IntraTellerReceipt And CrDr = TransactionNatureEnum.Clearing_Credit) Then
 							If GetTellerGLAcno(mvarToCashierNo, lToAcno, strCurrCode, blnIsHoCash) Then
 								' If the other teller has no GL account, the second leg is skipped
 								' and only the first leg stays posted.
@@ -356,13 +356,13 @@ TranEntry:
 								TempToCashierNo = mvarCashierNumber
 								mvarCashierNumber = mvarToCashierNo
 								mvarToCashierNo = 0
-								If OptionId = eReceiptPayment.IntraTellerPayment And CrDr = eCrDr_Type.Cash_Debit Then
-									CrDr = eCrDr_Type.Clearing_Credit
+								If OptionId = eReceiptPayment.IntraTellerPayment And CrDr = TransactionNatureEnum.Cash_Debit Then
+									CrDr = TransactionNatureEnum.Clearing_Credit
 									OptionId = eReceiptPayment.IntraTellerReceipt
 									OrgOptionId = eReceiptPayment.IntraTellerPayment
-								ElseIf OptionId = eReceiptPayment.IntraTellerReceipt And CrDr = eCrDr_Type.Clearing_Credit Then
+								ElseIf OptionId = eReceiptPayment.IntraTellerReceipt And CrDr = TransactionNatureEnum.Clearing_Credit Then
 									OptionId = eReceiptPayment.IntraTellerPayment
-									CrDr = eCrDr_Type.Cash_Debit
+									CrDr = TransactionNatureEnum.Cash_Debit
 								End If
 								If MyDailyTrn Is Nothing Then MyDailyTrn = New bDailyTransactions
 								MyDailyTrn.ScrollID = lScrollID
@@ -408,7 +408,7 @@ CashDepoEntry:
 			' During authorisation pass the drawer is left alone and True is returned, except for
 			' AckPayment in these bank natures, which is credited further down.
 			If blnPass Then
-				If (GetBankNature() = eBanks_Type.Non_Scheduled_UCB OrElse GetBankNature() = eBanks_Type.Multi_State_HO OrElse GetBankNature() = eBanks_Type.Single_State_HO OrElse GetBankNature() = eBanks_Type.Single_State_HO_Cooperative) And (OptionId = eReceiptPayment.AckPayment) Then
+				If (GetBankNature() = BankNatureEnum.Non_Scheduled_UCB OrElse GetBankNature() = BankNatureEnum.Multi_State_HO OrElse GetBankNature() = BankNatureEnum.Single_State_HO OrElse GetBankNature() = BankNatureEnum.Single_State_HO_Cooperative) And (OptionId = eReceiptPayment.AckPayment) Then
 				Else
 					UpdateCashier = True
 					Exit Function
@@ -437,12 +437,12 @@ CashDepoEntry:
 					' nMulti is the sign applied to every note and coin count: 1 adds the counted
 					' notes to the drawer, -1 takes them out. If no branch below matches, it stays
 					' 0 and the denominations are left unchanged.
-					If mvarCrDr = eCrDr_Type.Clearing_Credit Or ((mvarOptionID = eReceiptPayment.AcToAcReceipt Or mvarOptionID = eReceiptPayment.LoanRecovery) And mvarCrDr = eCrDr_Type.NotDefined) _
+					If mvarCrDr = TransactionNatureEnum.Clearing_Credit Or ((mvarOptionID = eReceiptPayment.AcToAcReceipt Or mvarOptionID = eReceiptPayment.LoanRecovery) And mvarCrDr = TransactionNatureEnum.NotDefined) _
 					Or mvarOptionID = eReceiptPayment.AckPayment Or mvarOptionID = eReceiptPayment.DiscAddDDReceipt Or mvarOptionID = eReceiptPayment.IntraTellerReversalTeller1 Or mvarOptionID = eReceiptPayment.ClgReceiptOld Or mvarOptionID = eReceiptPayment.DiscAddAcReceipt Then
 
 						nMulti = 1
 
-					ElseIf mvarCrDr = eCrDr_Type.Cash_Debit Or ((mvarOptionID = eReceiptPayment.AcToAcPayment Or mvarOptionID = eReceiptPayment.LoanDisbur) And mvarCrDr = eCrDr_Type.NotDefined) _
+					ElseIf mvarCrDr = TransactionNatureEnum.Cash_Debit Or ((mvarOptionID = eReceiptPayment.AcToAcPayment Or mvarOptionID = eReceiptPayment.LoanDisbur) And mvarCrDr = TransactionNatureEnum.NotDefined) _
 					 Or mvarOptionID = eReceiptPayment.AckReceipt Or mvarOptionID = eReceiptPayment.IntraTellerReversalTeller2 Then
 
 						nMulti = -1
@@ -463,7 +463,7 @@ CashDepoEntry:
 					' totals here. The general credit and debit block below skips this option, so
 					' it is not added back.
 					If mvarOptionID = eReceiptPayment.DiscAddCashReceipt And blnReject = False And blnPass = False Then
-						If mvarCrDr = eCrDr_Type.Clearing_Credit Then
+						If mvarCrDr = TransactionNatureEnum.Clearing_Credit Then
 							nMulti = -1
 							.Receipt = .Receipt - 1
 							.Credit = .Credit - Amount
@@ -475,10 +475,10 @@ CashDepoEntry:
 					End If
 
 					If mvarOptionID = eReceiptPayment.MivinixCashCharges And blnReject = False And blnPass = False Then
-						If mvarCrDr = eCrDr_Type.Clearing_Credit Or mvarCrDr = eCrDr_Type.Lien_Credit Then
+						If mvarCrDr = TransactionNatureEnum.Clearing_Credit Or mvarCrDr = TransactionNatureEnum.Lien_Credit Then
 							nMulti = 1
 
-						ElseIf mvarCrDr = eCrDr_Type.Cash_Debit Or mvarCrDr = eCrDr_Type.Lien_Debit Then
+						ElseIf mvarCrDr = TransactionNatureEnum.Cash_Debit Or mvarCrDr = TransactionNatureEnum.Lien_Debit Then
 							nMulti = -1
 
 						End If
@@ -522,10 +522,10 @@ CashDepoEntry:
 						' Pass of an account-to-account payment still counts toward the totals,
 						' while other passes and all rejections do not add here.
 						If blnReject = False And (blnPass = False Or (blnPass And mvarOptionID = eReceiptPayment.AcToAcPayment)) Then
-							If mvarCrDr = eCrDr_Type.Clearing_Credit Or nMulti = 1 Then
+							If mvarCrDr = TransactionNatureEnum.Clearing_Credit Or nMulti = 1 Then
 								.Credit = .Credit + Amount
 								.Receipt = .Receipt + 1
-							ElseIf mvarCrDr = eCrDr_Type.Cash_Debit Or nMulti = -1 Then
+							ElseIf mvarCrDr = TransactionNatureEnum.Cash_Debit Or nMulti = -1 Then
 								.Debit = .Debit + Amount
 								.Payment = .Payment + 1
 							End If
@@ -549,7 +549,7 @@ CashDepoEntry:
 
 					End If
 
-					If (blnPass = True Or blnReject = True) And (OptionId = eReceiptPayment.AckPayment Or OptionId = eReceiptPayment.AckReceipt) And (GetBankNature() = eBanks_Type.Non_Scheduled_UCB OrElse GetBankNature() = eBanks_Type.Multi_State_HO OrElse GetBankNature() = eBanks_Type.Single_State_HO OrElse GetBankNature() = eBanks_Type.Single_State_HO_Cooperative) Then
+					If (blnPass = True Or blnReject = True) And (OptionId = eReceiptPayment.AckPayment Or OptionId = eReceiptPayment.AckReceipt) And (GetBankNature() = BankNatureEnum.Non_Scheduled_UCB OrElse GetBankNature() = BankNatureEnum.Multi_State_HO OrElse GetBankNature() = BankNatureEnum.Single_State_HO OrElse GetBankNature() = BankNatureEnum.Single_State_HO_Cooperative) Then
 						' In these bank natures, passing an AckPayment is what credits the drawer,
 						' matching the drawer update skipped at entry.
 						If (OptionId = eReceiptPayment.AckPayment And blnPass = True) Then

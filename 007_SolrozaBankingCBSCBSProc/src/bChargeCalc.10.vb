@@ -325,9 +325,9 @@ Partial Public Class bChargeCalc
                 .BranchCode = pnBrCode
                 lAcType = .gBaseType(pnAcno)
                 If lAcType = eAccountType.Deposit Then
-                    .VoucherType = eVoucherTypes.IDBI_ReferenceCode
+                    .VoucherType = VoucherTypesEnum.IDBI_ReferenceCode
                 Else
-                    .VoucherType = eVoucherTypes.JournalVch
+                    .VoucherType = VoucherTypesEnum.JournalVoucher
                 End If
                 .VoucherTakenFrom = eModuleType.SystemProcess
                 .TrnDate = ApplyDate
@@ -355,7 +355,7 @@ Partial Public Class bChargeCalc
                 End If
 
                 Dim lCanDo As Boolean = False
-                If .VoucherType = eVoucherTypes.JournalVch Then
+                If .VoucherType = VoucherTypesEnum.JournalVoucher Then
                     ' -1 marks the passing level as not yet read. Once read, it is reused for
                     ' later calls.
                     If mPassingLevel = -1 Then

@@ -173,7 +173,7 @@ Partial Public Class bChargeCalc : Inherits BusinessCommon
         Try
             ' Commercial banks take all arguments to GetServicetax. Everything below applies
             ' only to other bank natures.
-            If getBankNature() = BankNature.Commercial Then
+            If getBankNature() = BankNatureEnum.Commercial Then
                 mTotSTaxAmt = GetServicetax(mTaxCode, mTaxPatcode, pRetPLAcno, pWorkingDate, pInOutComm_Chg, pOutSTaxVoucherInfo, pServiceTaxApplicable, lockerTrn, mForReceivable, pSTaxAmt, pStaxInclude)
                 Return mTotSTaxAmt
             End If
@@ -234,7 +234,7 @@ Partial Public Class bChargeCalc : Inherits BusinessCommon
                         If lockerTrn = 1 Then
                             ' For locker transactions of Bank nature, a positive pSTaxAmt
                             ' passed in replaces the computed tax.
-                            If getBankNature() = BankNature.Bank AndAlso pSTaxAmt > 0 Then
+                            If getBankNature() = BankNatureEnum.Bank AndAlso pSTaxAmt > 0 Then
                                 mSTaxAmt = pSTaxAmt
                             End If
                         End If
@@ -252,7 +252,7 @@ Partial Public Class bChargeCalc : Inherits BusinessCommon
                         mData = Nothing
                         ' Here the charge is treated as including tax, so the tax is taken out
                         ' of it. Locker transactions for Bank or BSR keep the full charge.
-                        If Not (lockerTrn = 1 AndAlso (getBankNature() = BankNature.Bank OrElse getBankNature() = BankNature.BSR)) Then
+                        If Not (lockerTrn = 1 AndAlso (getBankNature() = BankNatureEnum.Bank OrElse getBankNature() = BankNatureEnum.BSR)) Then
                             pInOutComm_Chg = pInOutComm_Chg - mSTaxAmt
                         End If
                         ' Each voucher record has six ^-separated fields and ends with |. This
@@ -297,7 +297,7 @@ Partial Public Class bChargeCalc : Inherits BusinessCommon
                                     End If
 
                                     mTotSTaxAmt = mTotSTaxAmt + mAddONAmt
-                                    If Not (lockerTrn = 1 AndAlso (getBankNature() = BankNature.Bank OrElse getBankNature() = BankNature.BSR)) Then
+                                    If Not (lockerTrn = 1 AndAlso (getBankNature() = BankNatureEnum.Bank OrElse getBankNature() = BankNatureEnum.BSR)) Then
                                         pInOutComm_Chg = pInOutComm_Chg - mAddONAmt
                                     End If
                                     ' The net charge is clamped at 0 only inside the add-on

@@ -131,7 +131,7 @@ Partial Public Class bChargeCalc
                 End If
 
                 'Check whether HO allow to do transactions or not
-                If .HODesignatedStatus = BranchStatusEnum.HOBranch And .AllowPostingAtHO = PostingStatusEnum.HOPostingAllowed And .WANConnected = WanConnectionEnum.NotConnected Then
+                If .HODesignatedStatus = BranchStatusEnum.HeadOffice And .AllowPostingAtHO = PostingStatusEnum.HOPostingAllowed And .WANConnected = WanConnectionEnum.WANNotConnected Then
                     ' This is the only failure that appends two messages before returning.
                     objDaily.ErrorStr = objDaily.ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0019") & "|"
                     objDaily.ErrorStr = objDaily.ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0020") & "|"
@@ -181,7 +181,7 @@ Partial Public Class bChargeCalc
 
                 ' The call-back block applies to recurring and time deposits only, and a null
                 ' CallBackStatus passes.
-                If (.Item("BaseType") = BaseTypeEnum.R_Deposits Or .Item("BaseType") = BaseTypeEnum.TimeDeposits) And (objDaily.CrDr >= 4) Then
+                If (.Item("BaseType") = BaseTypeEnum.Recurring Or .Item("BaseType") = BaseTypeEnum.Term_Deposits) And (objDaily.CrDr >= 4) Then
                     If .Item("CallBackStatus") IsNot DBNull.Value Then
                         If .Item("CallBackStatus") = 1 Then
                             objDaily.ErrorStr = objDaily.ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0025") & "|"
@@ -305,8 +305,8 @@ Partial Public Class bChargeCalc
                     End If
                 End If
                 Select Case .Item("BaseType")
-                    Case BaseTypeEnum.Loans, BaseTypeEnum.OverDraft, BaseTypeEnum.R_Deposits, BaseTypeEnum.TimeDeposits
-                        If BranchMaster.HODesignatedStatus = BranchStatusEnum.BranchOffice Then
+                    Case BaseTypeEnum.Loans, BaseTypeEnum.eODAccount, BaseTypeEnum.Recurring, BaseTypeEnum.Term_Deposits
+                        If BranchMaster.HODesignatedStatus = BranchStatusEnum.Normal_Branch Then
                             ' No message is added here when IsValidForOffLine fails. Only its own
                             ' outcome decides the result.
                             If Not objDaily.IsValidForOffLine() Then
@@ -337,12 +337,12 @@ Partial Public Class bChargeCalc
                 Case TransactionNatureEnum.Credit, TransactionNatureEnum.Reversal_Credit, TransactionNatureEnum.Refund_Credit
                     Select Case objDaily.VoucherType
                         Case Enums.EnumClass.VoucherTypesEnum.PO
-                            If dtAcDetails.Rows(0).Item("BaseType") <> BaseTypeEnum.TimeDeposits Then
+                            If dtAcDetails.Rows(0).Item("BaseType") <> BaseTypeEnum.Term_Deposits Then
                                 objDaily.ErrorStr = objDaily.ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0127") & "|"
                                 Return False
                             End If
                         Case Enums.EnumClass.VoucherTypesEnum.CR_Clearing, Enums.EnumClass.VoucherTypesEnum.DR_Clearing
-                            If dtAcDetails.Rows(0).Item("BaseType") = BaseTypeEnum.TimeDeposits Then
+                            If dtAcDetails.Rows(0).Item("BaseType") = BaseTypeEnum.Term_Deposits Then
                                 objDaily.ErrorStr = objDaily.ErrorStr + GetBusinessMessage(BusinessResource.TransResource, "Trn0102") & "|"
                                 Return False
 
@@ -352,7 +352,7 @@ Partial Public Class bChargeCalc
                 Case TransactionNatureEnum.Reversal_Debit, TransactionNatureEnum.Debit, TransactionNatureEnum.Refund_Debit
                     ' A null DrAllowedAfterInsExpired counts as 0, so debits are limited by the
                     ' limit expiry date.
-                    If (dtAcDetails.Rows(0).Item("BaseType") = BaseTypeEnum.R_Deposits) And (dtAcDetails.Rows(0).IsNull("DrAllowedAfterInsExpired") OrElse dtAcDetails.Rows(0).Item("DrAllowedAfterInsExpired") = 0) Then
+                    If (dtAcDetails.Rows(0).Item("BaseType") = BaseTypeEnum.Recurring) And (dtAcDetails.Rows(0).IsNull("DrAllowedAfterInsExpired") OrElse dtAcDetails.Rows(0).Item("DrAllowedAfterInsExpired") = 0) Then
                         Dim lstrLimitStr As String = ""
                         Dim dtLimitDetails As Object = Nothing
                         Dim lobjLimitAccount As dLimitAccount = New dLimitAccount
@@ -381,7 +381,7 @@ Partial Public Class bChargeCalc
 
             ' Only loans, overdrafts and term loans are checked for balance short. Only this
             ' failure sets pRefIsBalShort.
-            If dtAcDetails.Rows(0).Item("BaseType") = BaseTypeEnum.Loans Or dtAcDetails.Rows(0).Item("BaseType") = BaseTypeEnum.OverDraft Or dtAcDetails.Rows(0).Item("BaseType") = BaseTypeEnum.TermLoans Then
+            If dtAcDetails.Rows(0).Item("BaseType") = BaseTypeEnum.Loans Or dtAcDetails.Rows(0).Item("BaseType") = BaseTypeEnum.eODAccount Or dtAcDetails.Rows(0).Item("BaseType") = BaseTypeEnum.TermLoanAc Then
                 'Check for Balance Short
                 If Not objDaily.IsValidForBalanceShort() Then
                     pRefIsBalShort = True

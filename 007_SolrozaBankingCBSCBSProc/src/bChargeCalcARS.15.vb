@@ -291,7 +291,7 @@ Partial Public Class bChargeCalcARS
                     bApplyDeposit = True
                 Case ChgApplyAmtTypeEnum.atBalOrDeposit
                     bApplyDeposit = True
-                Case ChgApplyAmtTypeEnum.atBalance
+                Case ChgApplyAmtTypeEnum.AccountBalance
                     bApplyDeposit = False
                 Case ChgApplyAmtTypeEnum.atCalculatedComm
                     bApplyDeposit = False

@@ -781,7 +781,7 @@ UpdateBranchLastChqNo:
             ''Check the balance to provision for the charges.
             If intPassReject = TransactionPassRejectEnum.Pass _
                 AndAlso decChargeAmt > 0 _
-                AndAlso (shtNature = BankNatureEnum.enICICI Or shtNature = BankNatureEnum.enUnionBankNepal) Then
+                AndAlso (shtNature = BankNatureEnum.enICICI Or shtNature = BankNatureEnum.Nepal) Then
                 ' The issue-charge balance check runs only on pass, only for a positive charge and
                 ' only for the two bank natures listed. A shortage exits with the message in
                 ' ErrorStr before any stock row is saved.
@@ -909,7 +909,7 @@ UpdateBranchLastChqNo:
                 ''Check and create stock indent
                 Dim objChqBkIndentTrn As New bChequeBookIndentTrn
                 ' The indent uses this object's ChequeType property, not the request's column.
-                objChqBkIndentTrn.CreateNewStockIndent(lngBranchId, shtPages, ChequeType, datIssueDate, enChqStationaryType.enumCheque, "", "", 0, iSpr, "CustomerInwardChqTrn:" & lgAuto)
+                objChqBkIndentTrn.CreateNewStockIndent(lngBranchId, shtPages, ChequeType, datIssueDate, enChqStationaryType.Cheque, "", "", 0, iSpr, "CustomerInwardChqTrn:" & lgAuto)
                 objChqBkIndentTrn = Nothing
                 ''raise the alert regarding the cheque book issue 
                 Dim objCustomerAlerts As New dCustomerAlerts
@@ -1112,7 +1112,7 @@ UpdateBranchLastChqNo:
             shtNature = getBankNature
             'call identifies that chq book is being issue to customer account
             'this will consider cheque book issue charges if any balance is available
-            If ChequeBookIssueCharges > 0 AndAlso shtNature = BankNatureEnum.enUnionBankNepal Then 'NEPAL = 12
+            If ChequeBookIssueCharges > 0 AndAlso shtNature = BankNatureEnum.Nepal Then 'NEPAL = 12
                 If IsBalanceShort(Acno, runTimeInformation, ChequeBookIssueCharges) Then
                     ErrorStr = runTimeInformation
                     blnRetVal = False
@@ -1218,7 +1218,7 @@ UpdateBranchLastChqNo:
                 AccountName = objAccount.Name
                 AcType = objAccount.AccountType.AlphaCode
                 AcCurrency = objAccount.CurrencyCode
-                If objAccount.BaseType <> BaseTypeEnum.enuAssetBase And objAccount.BaseType <> BaseTypeEnum.enuLiabilityBase Then
+                If objAccount.BaseType <> BaseTypeEnum.Assets And objAccount.BaseType <> BaseTypeEnum.enuLiabilityBase Then
                     If Not objAccount.IsValidAccount Then
                         IsValidAccount = False
                         ErrorStr = ErrorStr & objAccount.ErrorStr & "|"
@@ -1229,7 +1229,7 @@ UpdateBranchLastChqNo:
                 End If
                 ' Investment and term deposit base accounts are exempt from the product's cheque
                 ' book facility flag.
-                If objAccount.AccountType.CheqBkFacilityApplicable = False AndAlso objAccount.BaseType <> BaseTypeEnum.enuInvestmentBase AndAlso objAccount.BaseType <> BaseTypeEnum.enuTermDepositsBase Then
+                If objAccount.AccountType.CheqBkFacilityApplicable = False AndAlso objAccount.BaseType <> BaseTypeEnum.InvestmentAccounts AndAlso objAccount.BaseType <> BaseTypeEnum.Term_Deposits Then
                     IsValidAccount = False
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1434") & "|"
                     Exit Function
@@ -1347,7 +1347,7 @@ UpdateBranchLastChqNo:
             objChgCalc = New bChargeCalc
             lngVType = Val(Strings.Mid(dblAcNo, 1, 4))
             vWorkingDate = FetchWorkingDate(0)
-            getChequeBookIssueChgs = objChgCalc.GetRunTimeChgForPatternSubPattern((dblAcNo), ChargesEnum.enuChequeBookIssue, strPatNo, strSubPatNo, dblLPLAc, lgTotalLeafs, pPages, 0, False, False, 0, pOutServiceTax, pOutServTaxInfo, pOutServiceTaxVouchInfo, 0, False, pNoofBook, 0)
+            getChequeBookIssueChgs = objChgCalc.GetRunTimeChgForPatternSubPattern((dblAcNo), EnumCharges.ChargesEnum.chgChequebookIssueCharges, strPatNo, strSubPatNo, dblLPLAc, lgTotalLeafs, pPages, 0, False, False, 0, pOutServiceTax, pOutServTaxInfo, pOutServiceTaxVouchInfo, 0, False, pNoofBook, 0)
             errorMsg = objChgCalc.ErrorStr
             Exit Function
         Catch ex As Exception
@@ -1369,7 +1369,7 @@ UpdateBranchLastChqNo:
             objChgCalc = New bChargeCalc
             lngVType = Val(Strings.Mid(dblAcNo, 1, 4))
             vWorkingDate = FetchWorkingDate(0)
-            getChequeBookPostageChgs = objChgCalc.GetRunTimeChgForPatternSubPattern((dblAcNo), ChargesEnum.enuChqBookPostage, strPatNo, strSubPatNo, dblLPLAc, lgTotalLeafs, pPages, 0, False, False, 0, pOutServiceTax, pOutServTaxInfo, pOutServiceTaxVouchInfo, 0, False, pNoofBook, 0)
+            getChequeBookPostageChgs = objChgCalc.GetRunTimeChgForPatternSubPattern((dblAcNo), EnumCharges.ChargesEnum.chgChequebookPostageCharges, strPatNo, strSubPatNo, dblLPLAc, lgTotalLeafs, pPages, 0, False, False, 0, pOutServiceTax, pOutServTaxInfo, pOutServiceTaxVouchInfo, 0, False, pNoofBook, 0)
             Exit Function
         Catch ex As Exception
             Throw LANVOVEXError(ex, "getChequeBookPostageChgs", gModuleName)
@@ -1393,7 +1393,7 @@ UpdateBranchLastChqNo:
             blnRetVal = objAc.GetRecord(pAcNo)
             If blnRetVal Then
                 objAcM = objAc.AccountMaster
-                If objAc.Status = AccountStatusEnum.enuFreezed Then
+                If objAc.Status = AccountStatusEnum.Frozen Then
                     sOutAcMsg = GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0261") & "|"  '"A/C FREEZED"
                 End If
                 ' The charge is part of the shortage test. Example: clear 500 + flexi 0 + drawing
@@ -1430,7 +1430,7 @@ UpdateBranchLastChqNo:
             GenerateChargesVouchers = False
             vWorkingDate = FetchWorkingDate(lgBranchId)
             objChgCalc = New bChargeCalc
-            lngPlAc = objChgCalc.GetPlAcNoForChg(ChargesEnum.enuChequeBookIssue, dblAcNo, 0)
+            lngPlAc = objChgCalc.GetPlAcNoForChg(EnumCharges.ChargesEnum.chgChequebookIssueCharges, dblAcNo, 0)
             ' Nothing is posted and False is returned when the charge is not positive or no P&L
             ' account is set for cheque book issue charges on this account.
             If crChgAmt > 0 And lngPlAc > 0 Then
@@ -1447,7 +1447,7 @@ UpdateBranchLastChqNo:
                         ' pSuper goes in as the pending charge's operator and lgOpr as its
                         ' supervisor. Both the amount and the pending amount receive the same
                         ' shortfall.
-                        MarkPendingChgForChqBkChg(lgBranchId, dblAcNo, vWorkingDate, lngPlAc, crChgAmt - crChgAmtAvailable, ChargesEnum.enuChequeBookIssue, vWorkingDate, lgTerminalNo, (crChgAmt - crChgAmtAvailable), pSuper, lgOpr, pRefNo, strAcMsg)
+                        MarkPendingChgForChqBkChg(lgBranchId, dblAcNo, vWorkingDate, lngPlAc, crChgAmt - crChgAmtAvailable, EnumCharges.ChargesEnum.chgChequebookIssueCharges, vWorkingDate, lgTerminalNo, (crChgAmt - crChgAmtAvailable), pSuper, lgOpr, pRefNo, strAcMsg)
                         crChgAmt = crChgAmtAvailable
                     End If
                 End If
@@ -1802,7 +1802,7 @@ UpdateBranchLastChqNo:
                 Else
                     objChqBkIndent = New bChequeBookIndentTrn
                     ' ChequeType here is this object's property, not a column of the lost entry.
-                    objChqBkIndent.CreateNewStockIndent(rsLostTrn.Rows(0)("BranchCode"), rsLostTrn.Rows(0)("Pages"), ChequeType, vOpenDate, enChqStationaryType.enumCheque, "", "", 0, iSpr, "LostInwardChqTrn:" & lgAuto)
+                    objChqBkIndent.CreateNewStockIndent(rsLostTrn.Rows(0)("BranchCode"), rsLostTrn.Rows(0)("Pages"), ChequeType, vOpenDate, enChqStationaryType.Cheque, "", "", 0, iSpr, "LostInwardChqTrn:" & lgAuto)
                     objChqBkIndent = Nothing
                 End If
                 PassRejectForLostEntry = blnRetVal
@@ -2217,12 +2217,12 @@ UpdateBranchLastChqNo:
             GeneratePostageChargesVouchers = False
             vWorkingDate = FetchWorkingDate(lgBranchId)
             objChgCalc = New bChargeCalc
-            lngPlAc = objChgCalc.GetPlAcNoForChg(ChargesEnum.enuChqbkPostcharge, dblAcNo, 0)
+            lngPlAc = objChgCalc.GetPlAcNoForChg(EnumCharges.ChargesEnum.chgChequebookPostageCharges, dblAcNo, 0)
             If crChgAmt > 0 And lngPlAc > 0 Then
                 ''Check The Balance to Provision for the Charges 
                 If Not IsBalAvailableForChg(dblAcNo, crChgAmt, vWorkingDate, lgOpr) Then
                     If Not BalanceAvailForChqBkChg(dblAcNo, strAcMsg, crChgAmt, crChgAmtAvailable) Then
-                        MarkPendingChgForChqBkChg(lgBranchId, dblAcNo, vWorkingDate, lngPlAc, crChgAmt - crChgAmtAvailable, ChargesEnum.enuChqbkPostcharge, vWorkingDate, lgTerminalNo, (crChgAmt - crChgAmtAvailable), pSuper, lgOpr, pRefNo, strAcMsg)
+                        MarkPendingChgForChqBkChg(lgBranchId, dblAcNo, vWorkingDate, lngPlAc, crChgAmt - crChgAmtAvailable, EnumCharges.ChargesEnum.chgChequebookPostageCharges, vWorkingDate, lgTerminalNo, (crChgAmt - crChgAmtAvailable), pSuper, lgOpr, pRefNo, strAcMsg)
                         crChgAmt = crChgAmtAvailable
                     End If
                 End If

@@ -246,7 +246,7 @@ Partial Public Class bClearingTransactions
                                     End If
                                 End If
 
-                                If VoucherTakenFrom = ModuleTypesEnum.eutilityPayments Then
+                                If VoucherTakenFrom = ModuleTypesEnum.Utility Then
 
                                     ' Particulars is split on "@" as operation, slip number and
                                     ' cheque number. Val gives 0 for a non-numeric part, and fewer
@@ -270,7 +270,7 @@ Partial Public Class bClearingTransactions
                                     End With
                                 End If
 
-                                If VoucherTakenFrom = ModuleTypesEnum.eOCCOBCReceive Then
+                                If VoucherTakenFrom = ModuleTypesEnum.OCCOBCReceive Then
                                     ObjocBCReceive = New bOCCOBCReceive
                                     With ObjocBCReceive
                                         .OperationType = 5 'as if issue

@@ -127,7 +127,7 @@ Partial Public Class bClearingTransactions
 
                 ' The branch check is skipped for GL accounts and when no branch code is set
                 ' (0).
-                If .BaseType <> ACCOUNTBASETYPE.GLAcc And mvarBranchCode > 0 Then
+                If .BaseType <> BaseTypeEnum.GL_ACCONUT_TYPE And mvarBranchCode > 0 Then
                     If gBranchCode(dblAcNo) <> mvarBranchCode And .AllowAccessFromOtherBranch = 0 Then
                         IsValidAccount = False
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0336") & "|" 'Account does not belong to this branch!
@@ -138,7 +138,7 @@ Partial Public Class bClearingTransactions
                 ' The KYC limit check applies only to current accounts whose type allows
                 ' opening without KYC (1 or 2). It uses Amount and TrnDate, and CDate throws
                 ' when TrnDate is not a date.
-                If objAccounts.BaseType = ACCOUNTBASETYPE.CurrentAc Then
+                If objAccounts.BaseType = BaseTypeEnum.CurrentAccount Then
                     If objAccounts.AccountType.AcOpenWithoutKYC = 1 OrElse objAccounts.AccountType.AcOpenWithoutKYC = 2 Then
                         If Not objAccounts.AllowTrnInCaseOfKYCNormsAcOpen(objAccounts.CustomerNumber, Amount, objAccounts.AccountType.MaxBalanceLmt, objAccounts.AccountType.MaxCrLimitPerMonth, strStatus, TrnProcessType, Nothing, CDate(TrnDate), True, objAccounts.AccountType.AcOpenWithoutKYC) Then
                             ErrorStr = ErrorStr & strStatus
@@ -183,9 +183,9 @@ Partial Public Class bClearingTransactions
                 If MyTrnOption = EnumClass.BookingClgTrnOption.BookingClearing1 OrElse MyTrnOption = EnumClass.BookingClgTrnOption.bookingClearing2 OrElse MyTrnOption = EnumClass.BookingClgTrnOption.MulipleCreditAcBookingClearing Then
                     ' Loans are posted as LoanAdjustment and the other accepted base types as
                     ' TransferDebit.
-                    If .BaseType = ACCOUNTBASETYPE.CurrentAc Or .BaseType = ACCOUNTBASETYPE.DepositLoanAc Or .BaseType = ACCOUNTBASETYPE.SchemeAc Or .BaseType = ACCOUNTBASETYPE.Loans Or .BaseType = ACCOUNTBASETYPE.GLAcc Then
+                    If .BaseType = BaseTypeEnum.CurrentAccount Or .BaseType = BaseTypeEnum.DepositLoan Or .BaseType = BaseTypeEnum.SchemeAccounts Or .BaseType = BaseTypeEnum.Loans Or .BaseType = BaseTypeEnum.GL_ACCONUT_TYPE Then
                         mvarVoucherType = EnumClass.VoucherTypesEnum.TransferDebit
-                        If .BaseType = ACCOUNTBASETYPE.Loans Then mvarVoucherType = EnumClass.VoucherTypesEnum.LoanAdjustment
+                        If .BaseType = BaseTypeEnum.Loans Then mvarVoucherType = EnumClass.VoucherTypesEnum.LoanAdjustment
                     Else
                         IsValidAccount = False
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0337") & "|" 'Invalid account base type!
@@ -193,11 +193,11 @@ Partial Public Class bClearingTransactions
                 End If
 
                 If MyTrnOption = EnumClass.BookingClgTrnOption.bookingClgCurrenyPaymentOrder Then
-                    If Not .BaseType = ACCOUNTBASETYPE.GLAcc Then
+                    If Not .BaseType = BaseTypeEnum.GL_ACCONUT_TYPE Then
                         IsValidAccount = False
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0338") & "|" 'Invalid account base type!
                     Else
-                        If Not .AcType = AccountTypeEnum.GeneralLedger Then
+                        If Not .AcType = AccountTypeEnum.GL Then
                             IsValidAccount = False '"Invalid account base type!"
                             ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0338") & "|"
                         Else
@@ -215,12 +215,12 @@ Partial Public Class bClearingTransactions
 
                 ' When Service Cash Note clearing
                 If MyTrnOption = EnumClass.BookingClgTrnOption.ServiceCashNote Then
-                    If Not (.BaseType = ACCOUNTBASETYPE.GLAcc) And Not (.BaseType = 3) Then
+                    If Not (.BaseType = BaseTypeEnum.GL_ACCONUT_TYPE) And Not (.BaseType = 3) Then
                         IsValidAccount = False
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0339") & "|" 'Invalid account type, Service Cash Note allow in only Cash or Loan Deposit(COD) account
                     Else
                         ' The voucher type is set to BCSN even when this check fails.
-                        If Not (.AcType = AccountTypeEnum.GeneralLedger) And Not (.BaseType = 3) Then
+                        If Not (.AcType = AccountTypeEnum.GL) And Not (.BaseType = 3) Then
                             IsValidAccount = False
                             ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0339") & "|" 'Invalid account type, Service Cash Note allow in only Cash or Loan Deposit(COD) account
                         End If
@@ -236,7 +236,7 @@ Partial Public Class bClearingTransactions
                             IsValidAccount = False
                             ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0340") & "|" 'Account type mismatch!
                         Else
-                            If .DepositMaster.Status = DepositStatusEnum.Close Then
+                            If .DepositMaster.Status = DepositStatusEnum.Closed Then
                                 IsValidAccount = False
                                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0182") & "|" ' "Account is already closed!"
                                 Exit Function
@@ -328,8 +328,8 @@ Partial Public Class bClearingTransactions
                 ' account ends as TransferDebit, not LoanAdjustment, and a GL base type
                 ' account must also have AcType GeneralLedger.
                 If MyTrnOption = EnumClass.BookingClgTrnOption.BookingClearing2 Then
-                    If .BaseType = ACCOUNTBASETYPE.CurrentAc Or .BaseType = ACCOUNTBASETYPE.DepositLoanAc Or .BaseType = ACCOUNTBASETYPE.SchemeAc Or .BaseType = ACCOUNTBASETYPE.Loans Or _
-                       (.BaseType = ACCOUNTBASETYPE.GLAcc And .AcType = AccountTypeEnum.GeneralLedger) Then
+                    If .BaseType = BaseTypeEnum.CurrentAccount Or .BaseType = BaseTypeEnum.DepositLoan Or .BaseType = BaseTypeEnum.SchemeAccounts Or .BaseType = BaseTypeEnum.Loans Or _
+                       (.BaseType = BaseTypeEnum.GL_ACCONUT_TYPE And .AcType = AccountTypeEnum.GL) Then
                         mvarVoucherType = EnumClass.VoucherTypesEnum.TransferDebit
                     Else
                         IsValidAccount = False

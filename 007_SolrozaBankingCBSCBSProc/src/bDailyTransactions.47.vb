@@ -179,9 +179,9 @@ Partial Public Class bDailyTransactions
                     End If
 
                     .Particulars = "Locker Penal PL Voucher Against Trans# " & TrnAuto & "  " & LockerDetails.LockerType & " - " & LockerDetails.LockerNumber
-                    .VoucherType = VoucherTypesEnum.ptContraVoucher
-                    .VoucherTakenFrom = ModuleTypesEnum.mtLockerModule
-                    .TrnProcessType = TransProcessEnum.tsPosting
+                    .VoucherType = VoucherTypesEnum.ContraVoucher
+                    .VoucherTakenFrom = ModuleTypesEnum.Locker
+                    .TrnProcessType = TransProcessEnum.Posting
                     .CrDr = CrDr
                     .Authorised = 1             'Authorised
                     .DenominationFlag = DenominationFlag
@@ -281,7 +281,7 @@ Partial Public Class bDailyTransactions
             objDaily = New dDailytransactions
             myDataTable = objDaily.GetBackDateTransRecord(pAutoNo)
                 myDailyRow = myDataTable.Rows(0)
-            If OptionForAutho = TransactionPassRejectEnum.tsPass Then
+            If OptionForAutho = TransactionPassRejectEnum.Pass Then
                 ' On pass, the stored debit and credit legs are posted. DBNull particulars become
                 ' empty strings, and the entry's original node, operator and date are kept.
                 mPost = InsertUpdateBackDatedTrn(CInt(myDailyRow("BranchCode")), CDate(myDailyRow("TrnDate")), CDec(myDailyRow("Amount")), CLng(myDailyRow("DebitAcNo")), CStr(IIf(IsDBNull(myDailyRow("DebitParti")), "", myDailyRow("DebitParti"))), CLng(myDailyRow("CreditAcNo")), CStr(IIf(IsDBNull(myDailyRow("CreditParti")), "", myDailyRow("CreditParti"))), CInt(myDailyRow("EntryNode")), CInt(myDailyRow("EntryOpr")), CDate(myDailyRow("EntryDate")), CType(myDailyRow("ModuleType"), ModuleTypesEnum), False, pSpr)
@@ -294,7 +294,7 @@ Partial Public Class bDailyTransactions
             ' If posting returns False, the record is left unchanged and False is returned.
             If mPost = True Then
                 myDailyRow("Authorised") = 1
-                If OptionForAutho = TransactionPassRejectEnum.tsPass Then
+                If OptionForAutho = TransactionPassRejectEnum.Pass Then
                     ' Status 0 marks a passed entry and 9 a rejected one, and both are set to
                     ' Authorised 1.
                     myDailyRow("StatuS") = 0
@@ -349,9 +349,9 @@ Partial Public Class bDailyTransactions
                 mReturn = False
             Else
                 Select Case CrDr
-                    Case TransactionNatureEnum.dtChargesDebit, TransactionNatureEnum.dtContraDebit, TransactionNatureEnum.dtDebit
+                    Case TransactionNatureEnum.dtChargesDebit, TransactionNatureEnum.dtContraDebit, TransactionNatureEnum.Debit
                         mReturn = IsValidDebitsforchg()
-                    Case TransactionNatureEnum.dtCredit, TransactionNatureEnum.dtChargesCredit, TransactionNatureEnum.dtContraCredit
+                    Case TransactionNatureEnum.Credit, TransactionNatureEnum.dtChargesCredit, TransactionNatureEnum.dtContraCredit
                         mReturn = IsValidCredits()
                 End Select
             End If
@@ -425,16 +425,16 @@ Partial Public Class bDailyTransactions
                             ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0022") & "|"
                             isValidAccount = False
                         End If
-                    Case AccountStatusEnum.asInOperative
+                    Case AccountStatusEnum.InOperative
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0023") & "|"
                         isValidAccount = False
                     Case AccountStatusEnum.asPartialFreezed
-                        If CrDr = TransactionNatureEnum.dtDebit Or CrDr = TransactionNatureEnum.dtChargesDebit Or CrDr = TransactionNatureEnum.dtContraDebit Then
+                        If CrDr = TransactionNatureEnum.Debit Or CrDr = TransactionNatureEnum.dtChargesDebit Or CrDr = TransactionNatureEnum.dtContraDebit Then
                             ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0024") & "|"
                             isValidAccount = False
                         End If
                     Case AccountStatusEnum.asMatured
-                        If _BankNature = BankNatureEnum.bnIslamicBank Then
+                        If _BankNature = BankNatureEnum.IslamicBank Then
                             WarningMessages = WarningMessages & GetBusinessMessage(BusinessResource.TransResource, "Trn0658") & "|"
                         Else
                             ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0658") & "|"
@@ -533,7 +533,7 @@ Partial Public Class bDailyTransactions
                 ' And binds tighter than Or. Remittance takes the account currency at any process
                 ' type, while negotiated instruments do so only at posting.
                 If (mvarVoucherTakenFrom = Solroza.Banking.CBS.Enums.EnumClass.ModuleTypesEnum.mtRemittance) Or (mvarVoucherTakenFrom = ModuleTypesEnum.mtNegotiatedInstruments _
-                            And TrnProcessType = TransProcessEnum.tsPosting) Then
+                            And TrnProcessType = TransProcessEnum.Posting) Then
                     mvarCurrencyCode = sAccountCurrency
 
                 Else
@@ -622,14 +622,14 @@ Partial Public Class bDailyTransactions
 
                         ' A narration voucher in a currency other than the account's leaves here
                         ' and returns False.
-                        If mvarVoucherType = VoucherTypesEnum.ptNarration Then
+                        If mvarVoucherType = VoucherTypesEnum.NARRATION Then
                             Exit Function
                         End If
 
                         If TrnProcessType = TransProcessEnum.tsAuthorisation Or TrnProcessType = TransProcessEnum.tsRestore Then
                             ' In a cross-currency case, a contra voucher with a cheque and a
                             ' nature above 3 is refused unless it goes through a bank draft.
-                            If mvarVoucherType = VoucherTypesEnum.ptContraVoucher And mvarChequeNumber > 0 And CInt(mvarCrDr) > 3 And RemitDetails.TransactionThrough <> RemittanceTransTypeEnum.rmBankDraft Then
+                            If mvarVoucherType = VoucherTypesEnum.ContraVoucher And mvarChequeNumber > 0 And CInt(mvarCrDr) > 3 And RemitDetails.TransactionThrough <> RemittanceTransTypeEnum.rmBankDraft Then
                                 isValidAccount = False
                                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0065") & "|"
                                 Exit Function
@@ -656,7 +656,7 @@ Partial Public Class bDailyTransactions
 
                         'Warning Message Remittance Rate Used
                         If TrnProcessType = TransProcessEnum.tsAuthorisation Or TrnProcessType = TransProcessEnum.tsRestore Or TrnProcessType = TransProcessEnum.tsCashAuthorisation Then
-                            If (CrDr = TransactionNatureEnum.dtDebit Or CrDr = TransactionNatureEnum.dtContraDebit) And RemitDetails.TransactionThrough = RemittanceTransTypeEnum.rmBankDraft Then
+                            If (CrDr = TransactionNatureEnum.Debit Or CrDr = TransactionNatureEnum.dtContraDebit) And RemitDetails.TransactionThrough = RemittanceTransTypeEnum.rmBankDraft Then
                                 ' Bank draft debits show rates to seven decimals, for example
                                 ' 1.2345678, while other cases round to four, giving 1.2346.
                                 WarningMessages = WarningMessages & String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0067"), curConverAmt.ToString("0.0000"), _

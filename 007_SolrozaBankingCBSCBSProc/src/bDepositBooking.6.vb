@@ -74,7 +74,7 @@ Partial Public Class bDepositBooking
             'Get the dues
             'Calculate the additional dues to date.
             '-------------------------------------
-            If GetBankNature() = eBankNature.ID_BANK_PACKS Then
+            If GetBankNature() = BankNatureEnum.ID_BANK_PACKS Then
                 ' Appending "" turns a Nothing field into an empty string, which Val reads as 0.
                 ' For every other bank nature the appraisal charge stays 0 and takes nothing from
                 ' the payment.
@@ -193,7 +193,7 @@ Partial Public Class bDepositBooking
             ' This compares the bank nature and then tests the result against True. For this bank
             ' the incoming values of the two due parameters become the dues. Those are the
             ' caller's values unless the calculation above ran.
-            If GetBankNature() = eBankNature.ID_BANK_NORTH_EAST_SMALL_FINANCE = True Then
+            If GetBankNature() = BankNatureEnum.ID_BANK_NORTH_EAST_SMALL_FINANCE = True Then
                 decExtraCurInt = decDueExtraCurrInt
                 decCurInt = decDueCurrInt
             End If

@@ -62,7 +62,7 @@ Partial Public Class bDepositMaster
                     mvarPreMatureInterestRate = FindRate(Me.InterestPattern, Me.DepositDate, Me.DepositAmount, Me.PreMatureMonths, Me.PreMatureDays, True)
                 End If
             Else
-                If objAccountType.BaseType = AccountBaseType.FixedDeposit Then    'TD
+                If objAccountType.BaseType = BaseTypeEnum.FixedDeposit Then    'TD
                     If Not mvarIsForPartWith Then
                         If Me.IsPreMature Then                          'CASE I 'Account is PreMature
                             If mvarSchemeNature = "R" Then

@@ -163,7 +163,7 @@ Partial Public Class bDepositMaster
                     mvarInterestDebitToAccount = mvarAmountDebitCredit
                     mvarInterestDebitToPayable = mvarAmountDebitCredit
 
-                Case VoucherTypesEnum.Transfer_Debit
+                Case VoucherTypesEnum.TransferDebit
                     ' Transfer debit moves the whole deposit with no interest legs.
                     mvarAmountDebitCredit = mvarDepositAmount
                     mvarAmountDebitToAccount = 0

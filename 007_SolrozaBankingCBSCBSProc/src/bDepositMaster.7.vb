@@ -202,7 +202,7 @@ Partial Public Class bDepositMaster
                     ' is that value plus NewInterest for BralerixCity and
                     ' mvarAmountDebitCredit for other banks. A nonzero test value can
                     ' therefore print as 0.00.
-                    If GetBankNature() = eBankNature.BralerixCity Then
+                    If GetBankNature() = BankNatureEnum.BralerixCity Then
                         VoucherNarration = VoucherNarration & String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0539"), OverDueAcno, VB6.Format(Me.mvarAmountDebitToOverDueAccount + Me.NewInterest, "#########0.00")) & "|"
                     Else
                         VoucherNarration = VoucherNarration & String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0539"), OverDueAcno, VB6.Format(Me.mvarAmountDebitCredit, "#########0.00")) & "|"
@@ -251,7 +251,7 @@ Partial Public Class bDepositMaster
                 End If
 
                 '--Caption Changed during Premature Period Terminate----
-                If (GetBankNature() = eBankNature.ChalDeposit Or GetBankNature() = eBankNature.Bralerix) And Me.mvarSchemeNature = "D" And NewInterest < 0 And mvarInterestCreditToPL <> 0 Then
+                If (GetBankNature() = BankNatureEnum.ChalDeposit Or GetBankNature() = BankNatureEnum.Bralerix) And Me.mvarSchemeNature = "D" And NewInterest < 0 And mvarInterestCreditToPL <> 0 Then
                     ' Reached only for ChalDeposit or Bralerix banks, scheme nature "D",
                     ' negative NewInterest and a nonzero PL credit. The PL credit then goes to
                     ' PLACForPenalPremComm instead of the interest-paid account.

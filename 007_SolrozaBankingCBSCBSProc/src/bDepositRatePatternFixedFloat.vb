@@ -122,7 +122,7 @@ Public Class bDepositRatePatternFixedFloat : Inherits BusinessCommon
                             .Rate1 = GetDecimalValue(RateOfInterest)
                         End With
                         ' Both dates passed here are the working date.
-                        Call objAccounts.SaveInterestDetails(IIf(IsValidTypeAcc = False, AcAddEditEnum.AcAddMode, AcAddEditEnum.AcEditMode), 2, Nothing, dtWorkingDate, dtWorkingDate)
+                        Call objAccounts.SaveInterestDetails(IIf(IsValidTypeAcc = False, AcAddEditEnum.Add, AcAddEditEnum.Modify), 2, Nothing, dtWorkingDate, dtWorkingDate)
                         ' The account is set back to unauthorised after its rate has changed.
                         Call objLn.executeQueryNew("Update accounts set authorised =0 where acno =" & objAccounts.AcNo, True, 180)
                         ' The principal due up to the working date is read from the schedule;
@@ -138,7 +138,7 @@ Public Class bDepositRatePatternFixedFloat : Inherits BusinessCommon
                         ' The remaining count is the total less those paid, for example 36 -
                         ' 12 = 24.
                         intRemainingInst = objAccounts.LoanDetails.NumberOfInst - objAccounts.LoanDetails.PaidInstalment
-                        objAccounts.LoanDetails.InsertUpdateRecord(DataUpdateEnum.EditMode)
+                        objAccounts.LoanDetails.InsertUpdateRecord(DataUpdateEnum.Update)
                         If objAccounts.isValidLoanRepSchd(objAccounts.AcNo, intRemainingInst, npTotODInterest, 1, npNewInstallment, intNumberOfInst, npNewPrincipal, True, objAccounts.LoanDetails.InstallmentType, True, pPrincipal, GetDecimalValue(RateOfInterest)) Then
                             ' Errors while writing the change history are caught and dropped
                             ' here, so the schedule rebuild below still runs for this account.
@@ -277,7 +277,7 @@ Public Class bDepositRatePatternFixedFloat : Inherits BusinessCommon
                             ' principal plus interest always equals the row amount.
                             objRepaySch.PrincipleBreakUp = Int(PPmt(pRate / 1200, objRepaySch.SerialNo, objLnDetails.NumberOfInst, -pBalanceAmount))
                             objRepaySch.interest = objRepaySch.Amount - objRepaySch.PrincipleBreakUp
-                            Call objRepaySch.InsertUpdateRecord(DataUpdateEnum.EditMode)
+                            Call objRepaySch.InsertUpdateRecord(DataUpdateEnum.Update)
                         End If
                     End If
                     ' Each row's balance is carried forward in pPrincipal and used by the next
@@ -620,7 +620,7 @@ Public Class bDepositRatePatternFixedFloat : Inherits BusinessCommon
             ' RecordChanges must run before FillRs, because it compares the values still held
             ' in the row with the new property values; after FillRs the two would match and no
             ' change would be logged.
-            If UpdateMode = DataUpdateEnum.EditMode Then RecordChanges()
+            If UpdateMode = DataUpdateEnum.Update Then RecordChanges()
 
             Call FillRs()
             InsertUpdateRecord = objData.InsertUpdateRecord(rsMain)

@@ -834,7 +834,7 @@ Public Class bDraftLost
                         ' An approved stop-payment issue posts the stop-pay charge, and an
                         ' approved reversal posts the reversal charge. A rejection posts no
                         ' charge.
-                        InsertUpdateRecord = Me.PostAcEntryForStopPayChg(Enums.EnumCharges.ChargesEnum.StopPayChg)
+                        InsertUpdateRecord = Me.PostAcEntryForStopPayChg(Enums.EnumCharges.ChargesEnum.chgStoppaymentIssue)
                     End If
                     ' When an authorisation is rejected and cashier updating is on, only the
                     ' denomination entry of the linked cashier transaction is rejected. Nothing
@@ -848,7 +848,7 @@ Public Class bDraftLost
                     End If
                 ElseIf OperationType = Enums.EnumClass.RemitTransOperationType.RE_Auth_PO Then
                     If RejectEntry = False Then
-                        InsertUpdateRecord = Me.PostAcEntryForStopPayChg(Enums.EnumCharges.ChargesEnum.chgStopPayReversal)
+                        InsertUpdateRecord = Me.PostAcEntryForStopPayChg(Enums.EnumCharges.ChargesEnum.chgStoppaymentReversal)
                     End If
                     If RejectEntry = True And blnUpdateCashier = True And CashierAuto > 0 Then
                         If CashierTrn Is Nothing Then
@@ -966,7 +966,7 @@ ExitProc:
             ' On success, the system stop-pay charge is calculated as a side effect into
             ' SysCalculatedCharges. The return value does not depend on it.
             If IsValid = True Then
-                Me.GetSysCalcCharges(DebitAcno, Enums.EnumCharges.ChargesEnum.StopPayChg, Amount, ChgPattern, ChgSubPattern) ''Stop-pay itself shld not be deductible for the CHGs
+                Me.GetSysCalcCharges(DebitAcno, Enums.EnumCharges.ChargesEnum.chgStoppaymentIssue, Amount, ChgPattern, ChgSubPattern) ''Stop-pay itself shld not be deductible for the CHGs
             End If
             objBranchMaster = Nothing
 
@@ -1648,7 +1648,7 @@ ExitProc:
                             .AcNo = DebitAcno
                             .DepositNumber = 0
                             .CrDr = Enums.EnumClass.TransactionNatureEnum.tnTransferDebit
-                            If pChgNo = Enums.EnumCharges.ChargesEnum.StopPayChg Then
+                            If pChgNo = Enums.EnumCharges.ChargesEnum.chgStoppaymentIssue Then
                                 .Particulars = "Charges Against StopPayment of DD "
                             Else
                                 .Particulars = "Charges Against StopPayment Reversal of DD "

@@ -93,8 +93,8 @@ Partial Public Class bFDInterest
                 .dlyTrnDate = WorkingDate
                 .Amount = pCurAmt
                 .dlyTrnAmount = pCurAmt
-                .dlyVoucherType = eVoucherTypes.Deposits
-                .dlyVoucherTakenFrom = eModuleID.FixedDeposit
+                .dlyVoucherType = VoucherTypesEnum.Deposits
+                .dlyVoucherTakenFrom = ModuleTypesEnum.FixedDeposit
                 .dlyOperator = Operator_Renamed
                 .dlySupervisor = Operator_Renamed
                 .dlyAuthorised = 1
@@ -228,13 +228,13 @@ Partial Public Class bFDInterest
                                         ' deducted.
                                         pCurAmt = pCurAmt + pCurAmtOverInt
                                         mInterest = pCurAmt
-                                        .CrDr = eTransactionNature.Credit
+                                        .CrDr = TransactionNatureEnum.Credit
                                         .AcNo = mECSpayGLAc
                                         .TrnType = 21
                                         .TrnDate = WorkingDate
                                         .Amount = mInterest
-                                        .VoucherType = eVoucherTypes.Deposits
-                                        .VoucherTakenFrom = eModuleID.FixedDeposit
+                                        .VoucherType = VoucherTypesEnum.Deposits
+                                        .VoucherTakenFrom = ModuleTypesEnum.FixedDeposit
                                         .OperatorID = Operator_Renamed
                                         .Supervisor = Operator_Renamed
                                         .Authorised = 1
@@ -254,10 +254,10 @@ Partial Public Class bFDInterest
                                             If .Accounts.GLPL.AccountNature = 8 Or .Accounts.GLPL.AccountNature = 5 Then
                                                 If .RemitDetails Is Nothing Then .RemitDetails = New bTrnRemitDetails
                                                 If .Accounts.GLPL.AccountNature = 8 Then
-                                                    .VoucherType = eVoucherTypes.BankersCheque
+                                                    .VoucherType = VoucherTypesEnum.BankersCheque
                                                     .RemitDetails.SUBTRCODE = "BC"
                                                 Else
-                                                    .VoucherType = eVoucherTypes.DemandDraft
+                                                    .VoucherType = VoucherTypesEnum.DemandDraft
                                                     .RemitDetails.SUBTRCODE = "DD"
                                                     .RemitDetails.RemConstituentBankCode = GetConstBankCode(.AcNo)
                                                 End If
@@ -277,7 +277,7 @@ Partial Public Class bFDInterest
                                             End If
                                         End If
                                         If .Accounts.BaseType = 5 Then
-                                            .VoucherType = eVoucherTypes.JournalVch
+                                            .VoucherType = VoucherTypesEnum.JournalVoucher
                                         End If
                                         .EntryNode = mvarNodeid
                                         .AuthorisationNode = mvarNodeid
@@ -385,8 +385,8 @@ Partial Public Class bFDInterest
                                                         .dlyTrnDate = WorkingDate
                                                         .Amount = Math.Abs(pCurAmt)
                                                         .dlyTrnAmount = Math.Abs(pCurAmt)
-                                                        .dlyVoucherType = eVoucherTypes.Deposits
-                                                        .dlyVoucherTakenFrom = eModuleID.FixedDeposit
+                                                        .dlyVoucherType = VoucherTypesEnum.Deposits
+                                                        .dlyVoucherTakenFrom = ModuleTypesEnum.FixedDeposit
                                                         .dlyOperator = Operator_Renamed
                                                         .dlySupervisor = Operator_Renamed
                                                         .dlyAuthorised = 1
@@ -426,10 +426,10 @@ Partial Public Class bFDInterest
                                                         mRecoup = True
                                                         If .RemitDetails Is Nothing Then .RemitDetails = New bTrnRemitDetails
                                                         If mAcContraIndex = 8 Then
-                                                            .VoucherType = eVoucherTypes.BankersCheque
+                                                            .VoucherType = VoucherTypesEnum.BankersCheque
                                                             .RemitDetails.SUBTRCODE = "BC"
                                                         Else
-                                                            .VoucherType = eVoucherTypes.DemandDraft
+                                                            .VoucherType = VoucherTypesEnum.DemandDraft
                                                             .RemitDetails.SUBTRCODE = "DD"
                                                             .RemitDetails.RemConstituentBankCode = GetConstBankCode(.AcNo)
                                                         End If
@@ -452,25 +452,25 @@ Partial Public Class bFDInterest
                                                     ' Contra type 5 is paid by journal voucher.
                                                     If mAcContraType = 5 Then
                                                         mRecoup = True
-                                                        .VoucherType = eVoucherTypes.JournalVch
+                                                        .VoucherType = VoucherTypesEnum.JournalVoucher
                                                     End If
                                                     ' Contra type 6 with GL code "R", in any case, is
                                                     ' paid as a loan repayment.
                                                     If mAcContraType = 6 AndAlso mAcGLCode.ToUpper() = "R" Then
                                                         mRecoup = True
-                                                        .VoucherType = eVoucherTypes.LoanPayment
+                                                        .VoucherType = VoucherTypesEnum.LoanPayment
                                                         .DepositNumber = 1
                                                     End If
                                                     ' Shares that need a voucher go through bDailyTrn.
                                                     ' All others are written straight to the daily
                                                     ' transactions on side 3.
                                                     If mRecoup Then
-                                                        .CrDr = eTransactionNature.Credit
+                                                        .CrDr = TransactionNatureEnum.Credit
                                                         .AcNo = mAmount(mLPCtr)
                                                         .TrnType = 21
                                                         .TrnDate = WorkingDate
                                                         .Amount = mInterest
-                                                        .VoucherTakenFrom = eModuleID.FixedDeposit
+                                                        .VoucherTakenFrom = ModuleTypesEnum.FixedDeposit
                                                         .OperatorID = Operator_Renamed
                                                         .Supervisor = Operator_Renamed
                                                         .Authorised = 1
@@ -512,7 +512,7 @@ Partial Public Class bFDInterest
                                                         ' and then passed at once as a loan repayment. This
                                                         ' happens only for bank nature 11 or the MIDETIA
                                                         ' setting. Otherwise the share is saved as it is.
-                                                        If .VoucherType = eVoucherTypes.JournalVch OrElse (GetBankNature() = 11 AndAlso mAcContraType = 4) Then
+                                                        If .VoucherType = VoucherTypesEnum.JournalVoucher OrElse (GetBankNature() = 11 AndAlso mAcContraType = 4) Then
                                                             If (ConfigurationManager.AppSettings("BankShortName") & "").ToUpper() = "MIDETIA" OrElse GetBankNature() = 11 Then
                                                                 .Accounts.GetRecordAll(.AcNo, Nothing, 0, 0)
                                                                 FillLoanInfoCommon(.Accounts.AccountType.GenerateInt7RecPayVch, bDailyTrn.Accounts, .Amount, WorkingDate, .Accounts.AccountType.ODIntOnDeposit)
@@ -572,8 +572,8 @@ Partial Public Class bFDInterest
                                                             .dlyTrnDate = WorkingDate
                                                             .Amount = mInterest
                                                             .dlyTrnAmount = mInterest
-                                                            .dlyVoucherType = eVoucherTypes.Deposits
-                                                            .dlyVoucherTakenFrom = eModuleID.FixedDeposit
+                                                            .dlyVoucherType = VoucherTypesEnum.Deposits
+                                                            .dlyVoucherTakenFrom = ModuleTypesEnum.FixedDeposit
                                                             .dlyOperator = Operator_Renamed
                                                             .dlySupervisor = Operator_Renamed
                                                             .dlyAuthorised = 1
@@ -621,7 +621,7 @@ Partial Public Class bFDInterest
 
 
                         With mTrn
-                            .dlyVoucherType = eVoucherTypes.Deposits
+                            .dlyVoucherType = VoucherTypesEnum.Deposits
                             ' A balancing entry is made only when at least one share was saved.
                             ' Its amount is the saved total, for example 600 + 400 = 1000 with the
                             ' list "A=60 / B=40 / ".
@@ -659,7 +659,7 @@ Partial Public Class bFDInterest
                                     .Acno = pAcNo
                                     .dlyDepositNumber = objDeposit.DepositNumber
                                     .dlyTrnDate = WorkingDate
-                                    .dlyVoucherTakenFrom = eModuleID.FixedDeposit
+                                    .dlyVoucherTakenFrom = ModuleTypesEnum.FixedDeposit
                                     .dlyOperator = Operator_Renamed
                                     .dlySupervisor = Operator_Renamed
                                     .dlyBranchCode = pBrCode

@@ -63,7 +63,7 @@ Partial Public Class bFDInterest
             ' value from the earlier entry.
             With mTransactions
 
-                .dlyCrDr = eTrnType.Credit
+                .dlyCrDr = TransactionNatureEnum.Credit
                 .dlyDepositNumber = objDeposit.DepositNumber
                 'incase of tds entry deposit number is 0 for TDS payable account
                 If pIsTDSEntry = 1 And Not (gBaseType(pAcNo) = eAccountType.eLoans) Then
@@ -93,7 +93,7 @@ Partial Public Class bFDInterest
                 .CurrencyCode = objDeposit.DispAcCurrency
                 If pIsTDSEntry = 1 Then
                     .dlyParticulars = " Tax Payable - by party " & objDeposit.Acno & "/" & CStr(objDeposit.DepositNumber)
-                    .dlyCrDr = eTrnType.Debit
+                    .dlyCrDr = TransactionNatureEnum.Debit
                 Else
                     .dlyParticulars = " Interest Receive  Int.Rate = " & objDeposit.InterestRate & " on " & objDeposit.DepositAmount & " from Int.Paid A/c " & IntPaidAcNo
                     ' A negative amount is stored as its absolute value with reversal particulars.
@@ -159,7 +159,7 @@ Partial Public Class bFDInterest
                     ' the account is not a loan. The result of this insert is not checked.
                     If Not (GetBankNature() = 11 And Not (gBaseType(pAcNo) = eAccountType.eLoans)) Then
                         If Not IncomeAcNo = RecoverCustA Then
-                            .dlyCrDr = eTrnType.Debit
+                            .dlyCrDr = TransactionNatureEnum.Debit
                             .dlyDepositNumber = 0
                             .dlyParticulars = " Tax Payable - by party " & objDeposit.Acno & "/" & CStr(objDeposit.DepositNumber)
                             .dlyTrnType = TrnType.DebitTransfer
@@ -207,7 +207,7 @@ Partial Public Class bFDInterest
                                     ' listed at 100 percent in the narration.
                                     pCurAmt = pCurAmt + pCurAmtOverInt
                                     mDistAmt = pCurAmt
-                                    .CrDr = eTrnType.Credit
+                                    .CrDr = TransactionNatureEnum.Credit
                                     .AcNo = pAcNoECS
                                     .TrnType = TrnType.CreditWithInDebitAc
                                     .TrnDate = WorkingDate
@@ -332,7 +332,7 @@ Partial Public Class bFDInterest
                             ' through mRecoverableint, and this account gets no credit.
                             If pCurAmt <= 0 Then
                                 With mTransactions
-                                    .dlyCrDr = eTrnType.Debit
+                                    .dlyCrDr = TransactionNatureEnum.Debit
                                     .dlyAcno = mForRemitChargeAc
                                     .Acno = mForRemitChargeAc
                                     .dlyTrnType = TrnType.CreditWithInDebitAc
@@ -412,7 +412,7 @@ Partial Public Class bFDInterest
                             ' The flag is not cleared for each account, so after one account sets
                             ' it, every later account in this loop goes through this path.
                             If vIsRemitRtnNode Then
-                                .CrDr = eTrnType.Credit
+                                .CrDr = TransactionNatureEnum.Credit
                                 .AcNo = vACNos(I)
                                 .TrnType = TrnType.CreditWithInDebitAc
                                 .TrnDate = WorkingDate
@@ -448,7 +448,7 @@ Partial Public Class bFDInterest
 
                             Else
                                 With mTransactions
-                                    .dlyCrDr = eTrnType.Credit
+                                    .dlyCrDr = TransactionNatureEnum.Credit
                                     .dlyAcno = vACNos(I)
                                     .Acno = vACNos(I)
                                     .dlyTrnType = TrnType.CreditWithInDebitAc
@@ -504,7 +504,7 @@ Partial Public Class bFDInterest
                             End If
                             .Amount = mTotalCompoundAmt
                             .dlyTrnAmount = mTotalCompoundAmt
-                            .dlyCrDr = eTrnType.Debit
+                            .dlyCrDr = TransactionNatureEnum.Debit
                             .dlyParticulars = objDeposit.Acno & "- Interest distributed on " & objDeposit.DepositAmount & " from Int.Paid A/c " & IntPaidAcNo
                             .dlyTrnProcessType = TransProcessEnum.OnlineProcess
                             .dlyEntryNode = mvarNodeid
@@ -536,7 +536,7 @@ Partial Public Class bFDInterest
                                 .dlyScrollID = vlngDailyScrollId
                                 .Amount = mTotalCompoundAmt
                                 .dlyTrnAmount = mTotalCompoundAmt
-                                .dlyCrDr = eTrnType.Debit
+                                .dlyCrDr = TransactionNatureEnum.Debit
                                 .dlyParticulars = mCustomerDetailsLUT & "- Interest distributed into" & mCustomerDetailsLUT
                                 .dlyTrnType = TrnType.RefInterestPaid
                                 .dlyTrnProcessType = TransProcessEnum.OnlineProcess

@@ -343,7 +343,7 @@ Partial Public Class bFDInterest
                     ' And binds tighter than Or, so the Deposit base type is tested only together
                     ' with the fixed scheme code. Recurring, daily and capital schemes pass on
                     ' their scheme nature alone.
-                    If objAcType.BaseType = BaseAccountType.Deposit And objAcType.SchemeNature = vcFixedDeposit Or objAcType.SchemeNature = vcReccuring Or objAcType.SchemeNature = vcDailyDeposit Or objAcType.SchemeNature = vcCapitalNote Then
+                    If objAcType.BaseType = BaseTypeEnum.Deposit And objAcType.SchemeNature = vcFixedDeposit Or objAcType.SchemeNature = vcReccuring Or objAcType.SchemeNature = vcDailyDeposit Or objAcType.SchemeNature = vcCapitalNote Then
                         IsFloatingFD = objAcType.IsFloatingFD
                         ' Reset for every scheme/currency row, because the loop below leaves it at
                         ' ToBranchCode + 1. If FromBranchCode is greater than ToBranchCode, no

@@ -316,7 +316,7 @@ Partial Public Class bFDInterest_Old
                     ' And binds tighter than Or here, so the term-deposit base type is
                     ' required only for "F" schemes; "R", "D" and "C" schemes qualify on
                     ' nature alone.
-                    If (objAcType.BaseType = AccountBaseType.TermDepositAccount And objAcType.SchemeNature = vcFixedDeposit) _
+                    If (objAcType.BaseType = BaseTypeEnum.Term_Deposits And objAcType.SchemeNature = vcFixedDeposit) _
                     Or objAcType.SchemeNature = vcReccuring Or objAcType.SchemeNature = vcDailyDeposit _
                     Or objAcType.SchemeNature = vcCapitalNote Then
 

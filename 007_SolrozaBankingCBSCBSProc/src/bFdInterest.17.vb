@@ -133,7 +133,7 @@ Partial Public Class bFDInterest
 
                 ' For INDUS the anticipated interest is overwritten with this period's amount,
                 ' whether or not the day-begin flag is set.
-                If GetBankNature() = BankNature.INDUS Then
+                If GetBankNature() = BankNatureEnum.INDUS Then
                     objDepMst.EnticipatedInterest = pIntAmt
                 End If
                 objDepMst = Nothing
@@ -149,7 +149,7 @@ Partial Public Class bFDInterest
             ' them leaves no amounts from a previous account.
             Call ClearViewStateForLoan()
             Dim lProcessFlag As Integer
-            If mLoanRepayWithBreakup = 1 OrElse (GetBankNature() = BankNature.BRISAREL) OrElse (GetBankNature() = BankNature.PRIDAVIO) OrElse (GetBankNature() = BankNature.SELTATRO) Then
+            If mLoanRepayWithBreakup = 1 OrElse (GetBankNature() = BankNatureEnum.BRISAREL) OrElse (GetBankNature() = BankNatureEnum.PRIDAVIO) OrElse (GetBankNature() = BankNatureEnum.SELTATRO) Then
                 lProcessFlag = 1
             Else
                 lProcessFlag = 0
@@ -367,7 +367,7 @@ Partial Public Class bFDInterest
             decUnRecInt = pObjAccount.AccountMaster.InterestInd7  'decunRecinte
             decRevInt = pObjAccount.AccountMaster.RevInterestInd7  'decreceivable
 
-            If GetBankNature() = BankNature.BRISAREL Then
+            If GetBankNature() = BankNatureEnum.BRISAREL Then
                 ' Appending "" and using Val turn an empty or non-numeric appraisal charge into 0.
                 ' Other banks leave it at 0, so that step takes nothing.
                 decAppraisalchg = CDec(Val(pObjAccount.AccountMaster.BCIssueCharges & ""))
@@ -468,7 +468,7 @@ Partial Public Class bFDInterest
                     decDueCurrInt = decDueCurrInt
                 End If
             End If
-            If GetBankNature() = BankNature.SELTATRO Then
+            If GetBankNature() = BankNatureEnum.SELTATRO Then
                 decDueExtraCurrInt = decDueExtraCurrIntCR
                 decDueCurrInt = decDueCurrInt
 

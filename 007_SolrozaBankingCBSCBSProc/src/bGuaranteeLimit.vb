@@ -467,7 +467,7 @@ Public Class bGuaranteeLimit : Inherits BusinessCommon : Implements IDisposable
                 GoTo ExitFn
             End If
             ' Cooperative banks skip the free-security check and go straight to success.
-            If GetBankNature = BankNature.vbCooperative Then GoTo label
+            If GetBankNature = BankNatureEnum.Cooperative Then GoTo label
 
             ' FetchWorkingDate's result is turned into a Date by CDate inside GetSecurityLineAmt.
             ' A value that cannot convert throws, and the error is wrapped by LANVOVEXError.
@@ -566,7 +566,7 @@ ExitFn:
             If IsEntryFromNewAcOpen Then
                 Me.Supervisor = pSupervisor
                 Me.Authorised = 1
-                Me.Status = StatusEnum.vbRejected
+                Me.Status = StatusEnum.Rejected
                 blnReject = True
                 If Me.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update) = False Then GoTo ExitFn
                 'Here we are adjusting used security amount
@@ -588,7 +588,7 @@ ExitFn:
                 If objCredit.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update) Then
                     Me.Supervisor = pSupervisor
                     Me.Authorised = 1
-                    Me.Status = StatusEnum.vbRejected
+                    Me.Status = StatusEnum.Rejected
                     If (Me.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)) Then
                         Reject = True
                     End If

@@ -414,7 +414,7 @@ Public Class bInActiveAccountHistory
             objChargeB = New bChargeCalc
 
             GenerateInActiveChargesEntries = True
-            lngAcNo = objChargeB.GetPlAcNoForChg(ChargesEnum.InActiveAccounts, Acno, BranchCode)
+            lngAcNo = objChargeB.GetPlAcNoForChg(ChargesEnum.chgAccountINOperativeDormant, Acno, BranchCode)
             ' When no income account is found for this charge, nothing is posted and the function
             ' still returns True.
             If lngAcNo > 0 Then
@@ -455,7 +455,7 @@ Public Class bInActiveAccountHistory
                     If GenerateInActiveChargesEntries = True Then
                         ' TrnAuto, CrDr and Particulars here belong to the credit leg just
                         ' inserted.
-                        AddRecToIncomeLekage(1, .BranchCode, .TrnDate, .TrnAuto, CLng(Acno), CLng(lngAcNo), .CrDr, .Particulars, ChargesEnum.InActiveAccounts, InActivePattern, InActiveSubPattern, CDec(InActiveCharges), SysCalcInActiveCharges, 0D, 0)
+                        AddRecToIncomeLekage(1, .BranchCode, .TrnDate, .TrnAuto, CLng(Acno), CLng(lngAcNo), .CrDr, .Particulars, ChargesEnum.chgAccountINOperativeDormant, InActivePattern, InActiveSubPattern, CDec(InActiveCharges), SysCalcInActiveCharges, 0D, 0)
                     End If
                 End With
             End If
@@ -474,7 +474,7 @@ Public Class bInActiveAccountHistory
         Dim objChargeB As bChargeCalc
         Try
             objChargeB = New bChargeCalc
-            getInActiveCharges = CDec(objChargeB.GetRunTimeChgForPatternSubPattern(Acno, ChargesEnum.InActiveAccounts, InActivePattern, InActiveSubPattern, poutPLAcno, 0, 0, BranchCode, True, False, 0D, 0D, "", "", 0D, False, 0, 0D))
+            getInActiveCharges = CDec(objChargeB.GetRunTimeChgForPatternSubPattern(Acno, ChargesEnum.chgAccountINOperativeDormant, InActivePattern, InActiveSubPattern, poutPLAcno, 0, 0, BranchCode, True, False, 0D, 0D, "", "", 0D, False, 0, 0D))
         Catch ex As Exception
             Throw LANVOVEXError(ex, "getInActiveCharges", g_modName)
         Finally

@@ -2458,7 +2458,7 @@ Public Class bLoanDetails
             '----------------------------------------------------------------------------------------------
             'Fetch the P & L Account Number for the Loan Disb Chg for Loan Account Debit & PL Credit
             '----------------------------------------------------------------------------------------------
-            mdcLoanProcessingCharges = mvarChgCalcClass.GetPlAcNoForChg(EnumCharges.ChargesEnum.LoanProcessingChg, pAcNo, 0)
+            mdcLoanProcessingCharges = mvarChgCalcClass.GetPlAcNoForChg(EnumCharges.ChargesEnum.chgLoanProcessCharges, pAcNo, 0)
             If pAcNo = 0 Or mdcLoanProcessingCharges = 0 Then
                 GenerateChargesVoucher = False
                 Exit Try

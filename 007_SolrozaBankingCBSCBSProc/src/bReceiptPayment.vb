@@ -1411,7 +1411,7 @@ Public Class bReceiptPayment
                                     ' The charges profit and loss account is resolved from the
                                     ' teller account found just above, so that lookup must
                                     ' come first.
-                                    .AcNo = oChargesCalculator.GetPlAcNoForChg(Enums.EnumCharges.ChargesEnum.MoneyExchangeCharges, mCashAccount, 0)
+                                    .AcNo = oChargesCalculator.GetPlAcNoForChg(Enums.EnumCharges.ChargesEnum.chgMoneyExchange, mCashAccount, 0)
 
                                     ' The second commission entry takes the credit side,
                                     ' balancing the pool entry of the same amount above.

@@ -79,7 +79,7 @@ Partial Public Class bStandingInstruction
                 ' The charge PL account is looked up again for each row because it depends on the
                 ' row's branch. A result of 0 means SI charges are neither added to the required
                 ' balance nor posted.
-                plAcNoForSICharges = bChg.GetPlAcNoForChg(ChargesEnum.CHSTNSICHG, 0, rowSI("BranchCode"))
+                plAcNoForSICharges = bChg.GetPlAcNoForChg(ChargesEnum.chgSICharges, 0, rowSI("BranchCode"))
                 ' The alert text is cleared for each row so one SI's messages do not reach another
                 ' SI's alert.
                 strUnExecuteAlerts.Remove(0, strUnExecuteAlerts.Length)
@@ -192,9 +192,9 @@ Partial Public Class bStandingInstruction
                             End If
                             'Added on(06/09/2005) when there is no single charges and calculated AS per STD Tran.
                             If plAcNoForSICharges = 0 Then
-                                rowSI("SIcharges") = bMisc.GetRunTimeChgForPatternSubPattern(0, ChargesEnum.CHSTNSICHG, rowSI("SIChargesCode").ToString, rowSI("SICHGSubPatt").ToString, plAcNoForSICharges, netAmt, 0, rowSI("BranchCode"), False, False, 0, 0, "", rowSI("STSIChargesVoucherInfo") & "", 0, False, 0, 0)
+                                rowSI("SIcharges") = bMisc.GetRunTimeChgForPatternSubPattern(0, ChargesEnum.chgSICharges, rowSI("SIChargesCode").ToString, rowSI("SICHGSubPatt").ToString, plAcNoForSICharges, netAmt, 0, rowSI("BranchCode"), False, False, 0, 0, "", rowSI("STSIChargesVoucherInfo") & "", 0, False, 0, 0)
                             Else
-                                rowSI("SIcharges") = bMisc.GetRunTimeChgForPatternSubPattern(0, ChargesEnum.CHSTNSICHG, rowSI("SIChargesCode").ToString, rowSI("SICHGSubPatt").ToString, 0, netAmt, 0, rowSI("BranchCode"), False, False, 0, 0, "", rowSI("STSIChargesVoucherInfo") & "", 0, False, 0, 0)
+                                rowSI("SIcharges") = bMisc.GetRunTimeChgForPatternSubPattern(0, ChargesEnum.chgSICharges, rowSI("SIChargesCode").ToString, rowSI("SICHGSubPatt").ToString, 0, netAmt, 0, rowSI("BranchCode"), False, False, 0, 0, "", rowSI("STSIChargesVoucherInfo") & "", 0, False, 0, 0)
 
                             End If
 
@@ -627,7 +627,7 @@ Partial Public Class bStandingInstruction
                                                 bDailyTrans.AcType = CType(Me(bRemPara.CommissionPLAC), Short)
                                                 bDailyTrans.ServiceTaxVoucherInfo = bDailyTrans.RemitDetails.CalcServiceTaxVoucherInfo
                                                 bDailyTrans.InsertUpdateRecord(DataUpdateEnum.Insert)
-                                                AddRecToIncomeLekage(1, bDailyTrans.BranchCode, bDailyTrans.TrnDate, bDailyTrans.TrnAuto, rowSI("DebitAcno"), bDailyTrans.AcNo, bDailyTrans.CrDr, bDailyTrans.Particulars, ChargesEnum.CHSTNINTRADDART23M, rowSI("DDCommPattern").ToString, rowSI("DDCommSubPattern").ToString, IIf(IsDBNull(rowSI("SysCalcCommission")) = True, 0, rowSI("SysCalcCommission")), bDailyTrans.Amount, Amount, 0)
+                                                AddRecToIncomeLekage(1, bDailyTrans.BranchCode, bDailyTrans.TrnDate, bDailyTrans.TrnAuto, rowSI("DebitAcno"), bDailyTrans.AcNo, bDailyTrans.CrDr, bDailyTrans.Particulars, ChargesEnum.chgDraftIssueCharges, rowSI("DDCommPattern").ToString, rowSI("DDCommSubPattern").ToString, IIf(IsDBNull(rowSI("SysCalcCommission")) = True, 0, rowSI("SysCalcCommission")), bDailyTrans.Amount, Amount, 0)
                                                 bDailyTrans.ServiceTaxVoucherInfo = ""
 
                                             Else
@@ -643,7 +643,7 @@ Partial Public Class bStandingInstruction
                                                 bDailyTrans.LedgerNumber = bDailyTrans.Accounts.Ledger
                                                 bDailyTrans.AcType = CType(Me(bRemPara.ExchangePLAC), Short)
                                                 bDailyTrans.InsertUpdateRecord(DataUpdateEnum.Insert)
-                                                AddRecToIncomeLekage(2, bDailyTrans.BranchCode, bDailyTrans.TrnDate, bDailyTrans.TrnAuto, rowSI("DebitAcno"), bDailyTrans.AcNo, bDailyTrans.CrDr, bDailyTrans.Particulars, ChargesEnum.CHSTNEXHTRADDEXHTRANSACT, rowSI("DDExchPattern").ToString, rowSI("DDExchSubPattern").ToString, IIf(IsDBNull(rowSI("SysCalcExchange")) = True, 0, rowSI("SysCalcExchange")), bDailyTrans.Amount, Amount, 0)
+                                                AddRecToIncomeLekage(2, bDailyTrans.BranchCode, bDailyTrans.TrnDate, bDailyTrans.TrnAuto, rowSI("DebitAcno"), bDailyTrans.AcNo, bDailyTrans.CrDr, bDailyTrans.Particulars, ChargesEnum.chgDraftIssueExchange, rowSI("DDExchPattern").ToString, rowSI("DDExchSubPattern").ToString, IIf(IsDBNull(rowSI("SysCalcExchange")) = True, 0, rowSI("SysCalcExchange")), bDailyTrans.Amount, Amount, 0)
                                             Else
                                                 bDailyTrans.RemitDetails.Exchange = 0
                                             End If
@@ -737,7 +737,7 @@ Partial Public Class bStandingInstruction
                                     bDailyTrans.VoucherType = VoucherTypesEnum.vtfContra
                                     bDailyTrans.ServiceTaxVoucherInfo = rowSI("STSIChargesVoucherInfo") & ""
                                     bDailyTrans.InsertUpdateRecord(DataUpdateEnum.Insert)
-                                    AddRecToIncomeLekage(1, bDailyTrans.BranchCode, bDailyTrans.TrnDate, bDailyTrans.TrnAuto, rowSI("DebitAcno"), bDailyTrans.AcNo, bDailyTrans.CrDr, bDailyTrans.Particulars, ChargesEnum.CHSTNSICHG, rowSI("SIChargesCode").ToString, rowSI("SICHGSubPatt").ToString, IIf(IsDBNull(rowSI("SysCalcSICharges")) = True, 0, rowSI("SysCalcSICharges")), bDailyTrans.Amount, Amount, 0)
+                                    AddRecToIncomeLekage(1, bDailyTrans.BranchCode, bDailyTrans.TrnDate, bDailyTrans.TrnAuto, rowSI("DebitAcno"), bDailyTrans.AcNo, bDailyTrans.CrDr, bDailyTrans.Particulars, ChargesEnum.chgSICharges, rowSI("SIChargesCode").ToString, rowSI("SICHGSubPatt").ToString, IIf(IsDBNull(rowSI("SysCalcSICharges")) = True, 0, rowSI("SysCalcSICharges")), bDailyTrans.Amount, Amount, 0)
                                     bDailyTrans.ServiceTaxVoucherInfo = ""
                                     'Changed service Tax is added for SI Charges(31/05/2005)
                                 End If
@@ -790,7 +790,7 @@ GoForNextBlock:
                             rowSI("NextMaturityDate") = DateAdd(DateInterval.Month, Int(dRemPeriod / 30), rowSI("NextMaturityDate"))
                         End If
                     End If
-                    plAcNoForSICharges = bChg.GetPlAcNoForChg(ChargesEnum.CHSTSINOTEXEC, rowSI("DebitAcno"), rowSI("BranchCode"))
+                    plAcNoForSICharges = bChg.GetPlAcNoForChg(ChargesEnum.chgSIUnExecutionCharges, rowSI("DebitAcno"), rowSI("BranchCode"))
 
                     ' An unexecution charge is posted only when it is non-null and non-zero and
                     ' the charge PL account is found. It posts both the debit-account leg and the

@@ -542,7 +542,7 @@ Partial Public Class bStandingInstruction : Inherits BusinessCommon
                         ' This path reads the debit account, branch and charge from dr rather than
                         ' from the properties. It posts only when the charge is non-null and
                         ' nonzero and a P&L account was found.
-                        SIChgPLAcNo = objChargeCalculation.GetPlAcNoForChg(ChargesEnum.eSICreationCharges, dr("DebitAcno"), dr("BranchCode"))
+                        SIChgPLAcNo = objChargeCalculation.GetPlAcNoForChg(ChargesEnum.chgSICreationCharges, dr("DebitAcno"), dr("BranchCode"))
                         If Not IsDBNull(dr("CreationCharges")) AndAlso dr("CreationCharges") <> 0 And _
                             SIChgPLAcNo <> 0 Then
 

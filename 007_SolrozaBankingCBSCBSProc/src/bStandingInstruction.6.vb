@@ -668,7 +668,7 @@ Partial Public Class bStandingInstruction
 
                                                 ' Both the system-calculated commission and the
                                                 ' amount posted are recorded.
-                                                AddRecToIncomeLekage(EnumServicePremType.CalculatedComm, objDailyTransactions.BranchCode, objDailyTransactions.TrnDate, objDailyTransactions.TrnAuto, oRow("DebitAcno"), objDailyTransactions.AcNo, objDailyTransactions.CrDr, objDailyTransactions.Particulars, EnumCharges.ChargesEnum.DDDDCommRecAgainst, oRow("DDCommPattern").ToString, oRow("DDCommSubPattern").ToString, IIf(IsDBNull(oRow("SysCalcCommission")), 0, oRow("SysCalcCommission")), objDailyTransactions.Amount, Amount, 0)
+                                                AddRecToIncomeLekage(EnumServicePremType.CalculatedComm, objDailyTransactions.BranchCode, objDailyTransactions.TrnDate, objDailyTransactions.TrnAuto, oRow("DebitAcno"), objDailyTransactions.AcNo, objDailyTransactions.CrDr, objDailyTransactions.Particulars, EnumCharges.ChargesEnum.chgDraftIssueCharges, oRow("DDCommPattern").ToString, oRow("DDCommSubPattern").ToString, IIf(IsDBNull(oRow("SysCalcCommission")), 0, oRow("SysCalcCommission")), objDailyTransactions.Amount, Amount, 0)
 
 
                                                 ' Cleared so the commission's service-tax info is
@@ -693,7 +693,7 @@ Partial Public Class bStandingInstruction
                                                 objDailyTransactions.AcType = gAccountType(objRemParam.ExchangePLAC)
                                                 objDailyTransactions.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
 
-                                                AddRecToIncomeLekage(EnumServicePremType.Exchange, objDailyTransactions.BranchCode, objDailyTransactions.TrnDate, objDailyTransactions.TrnAuto, oRow("DebitAcno"), objDailyTransactions.AcNo, objDailyTransactions.CrDr, objDailyTransactions.Particulars, EnumCharges.ChargesEnum.DDDDExchRecAgainst, oRow("DDExchPattern").ToString, oRow("DDExchSubPattern").ToString, IIf(IsDBNull(oRow("SysCalcExchange")), 0, oRow("SysCalcExchange")), objDailyTransactions.Amount, Amount, 0)
+                                                AddRecToIncomeLekage(EnumServicePremType.Exchange, objDailyTransactions.BranchCode, objDailyTransactions.TrnDate, objDailyTransactions.TrnAuto, oRow("DebitAcno"), objDailyTransactions.AcNo, objDailyTransactions.CrDr, objDailyTransactions.Particulars, EnumCharges.ChargesEnum.chgDraftIssueExchange, oRow("DDExchPattern").ToString, oRow("DDExchSubPattern").ToString, IIf(IsDBNull(oRow("SysCalcExchange")), 0, oRow("SysCalcExchange")), objDailyTransactions.Amount, Amount, 0)
                                             Else
                                                 ' Zeroing the exchange for the same reason when its
                                                 ' income account is missing.
@@ -793,7 +793,7 @@ Partial Public Class bStandingInstruction
                                         objDailyTransactions.ServiceTaxVoucherInfo = oRow("STSIChargesVoucherInfo") & ""
                                         objDailyTransactions.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
 
-                                        AddRecToIncomeLekage(1, objDailyTransactions.BranchCode, objDailyTransactions.TrnDate, objDailyTransactions.TrnAuto, oRow("DebitAcno"), objDailyTransactions.AcNo, objDailyTransactions.CrDr, objDailyTransactions.Particulars, EnumCharges.ChargesEnum.SICharges, oRow("SIChargesCode").ToString, oRow("SICHGSubPatt").ToString, IIf(IsDBNull(oRow("SysCalcSICharges")), 0, oRow("SysCalcSICharges")), objDailyTransactions.Amount, Amount, 0)
+                                        AddRecToIncomeLekage(1, objDailyTransactions.BranchCode, objDailyTransactions.TrnDate, objDailyTransactions.TrnAuto, oRow("DebitAcno"), objDailyTransactions.AcNo, objDailyTransactions.CrDr, objDailyTransactions.Particulars, EnumCharges.ChargesEnum.chgSICharges, oRow("SIChargesCode").ToString, oRow("SICHGSubPatt").ToString, IIf(IsDBNull(oRow("SysCalcSICharges")), 0, oRow("SysCalcSICharges")), objDailyTransactions.Amount, Amount, 0)
 
 
                                         ' Cleared so the SI-charge service-tax info does not reach
@@ -854,7 +854,7 @@ EndLoop:
                     End If
                     ' The unexecution charge sits outside the grace test, so it is booked on every
                     ' run that ends short, including runs inside the grace window.
-                    intBMAcntNoExec = objCharges.GetPlAcNoForChg(EnumCharges.ChargesEnum.SIUnexecutionCharges, oRow("DebitAcno"), oRow("BranchCode"))
+                    intBMAcntNoExec = objCharges.GetPlAcNoForChg(EnumCharges.ChargesEnum.chgSIUnExecutionCharges, oRow("DebitAcno"), oRow("BranchCode"))
                     If Not (IsDBNull(oRow("UnExecutionChg"))) AndAlso oRow("UnExecutionChg") <> 0 And intBMAcntNoExec <> 0 Then
                         ' The customer is debited first and the unexecution-charge account is
                         ' credited second. Each leg posts only if its account loads.

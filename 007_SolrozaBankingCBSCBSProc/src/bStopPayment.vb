@@ -1218,7 +1218,7 @@ Public Class bStopPayment
                 'Check for charges/service-tax
                 If IsValid = True And blnPass = False And blnReject = False Then
                     If IsStopReversal = Enums.EnumClass.StopReversalEnum.StopPayment Then
-                        getCharges(StopCharges, BranchCode, Acno, Enums.EnumCharges.ChargesEnum.StopPaymentCharges, lgStopLeafs, mvarStopPattern, mvarStopSubPattern, mvarStopWaiveCharges, ChgAmt, strServTaxInfo, strServTaxVouchInfo)
+                        getCharges(StopCharges, BranchCode, Acno, Enums.EnumCharges.ChargesEnum.chgStoppaymentIssue, lgStopLeafs, mvarStopPattern, mvarStopSubPattern, mvarStopWaiveCharges, ChgAmt, strServTaxInfo, strServTaxVouchInfo)
                         ServiceTaxAmt = ChgAmt
                         ServiceTaxInfo = strServTaxInfo
                         ServiceTaxVouchInfo = strServTaxVouchInfo
@@ -1317,7 +1317,7 @@ Public Class bStopPayment
                             Me.Supervisor = Supervisor
                             If InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update) = True Then
                                 If sngChgAmt > 0 Then
-                                    Pass = GenerateChargesEntry(Enums.EnumCharges.ChargesEnum.StopPaymentCharges, Acno, BranchCode, Pages, sngChgAmt, Supervisor, TerminalNo, sngActChgAmt)
+                                    Pass = GenerateChargesEntry(Enums.EnumCharges.ChargesEnum.chgStoppaymentIssue, Acno, BranchCode, Pages, sngChgAmt, Supervisor, TerminalNo, sngActChgAmt)
                                 End If
                                 ' Pass reports True once the record is saved, whatever
                                 ' GenerateChargesEntry returned.
@@ -1347,7 +1347,7 @@ Public Class bStopPayment
                                 End If
 
                                 If sngChgAmt > 0 Then
-                                    Pass = GenerateChargesEntry(Enums.EnumCharges.ChargesEnum.StopPaymentReversalCharges, Acno, BranchCode, Pages, sngChgAmt, Supervisor, TerminalNo, sngActChgAmt)
+                                    Pass = GenerateChargesEntry(Enums.EnumCharges.ChargesEnum.chgStoppaymentReversal, Acno, BranchCode, Pages, sngChgAmt, Supervisor, TerminalNo, sngActChgAmt)
                                 End If
                                 Pass = True
                             End If
@@ -1489,9 +1489,9 @@ Public Class bStopPayment
                         tmpbool = .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert)
                     End With
 
-                    If iChgType = Enums.EnumCharges.ChargesEnum.StopPaymentCharges Then
+                    If iChgType = Enums.EnumCharges.ChargesEnum.chgStoppaymentIssue Then
                         VoucherGenMsg = strOutAcMsg & String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg1404"), crChgAmt)
-                    ElseIf iChgType = Enums.EnumCharges.ChargesEnum.StopPaymentReversalCharges Then
+                    ElseIf iChgType = Enums.EnumCharges.ChargesEnum.chgStoppaymentReversal Then
                         VoucherGenMsg = strOutAcMsg & String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg1405"), crChgAmt)
 
                     End If
@@ -1516,10 +1516,10 @@ Public Class bStopPayment
                     .AuthorisationNode = lgTerminalNo
                     .AuthorisationTime = Now
                     .ActualCharge = crActualAmt
-                    If iChgType = Enums.EnumCharges.ChargesEnum.StopPaymentCharges Then
+                    If iChgType = Enums.EnumCharges.ChargesEnum.chgStoppaymentIssue Then
                         .Particulars = "Stop-Pay Charges"
                         .VoucherType = EnumClass.VoucherTypesEnum.StopPaymentCharges
-                    ElseIf iChgType = Enums.EnumCharges.ChargesEnum.StopPaymentReversalCharges Then
+                    ElseIf iChgType = Enums.EnumCharges.ChargesEnum.chgStoppaymentReversal Then
                         .Particulars = "Reversal Charges"
                         .VoucherType = EnumClass.VoucherTypesEnum.ReversalCharges
                     End If
@@ -1536,16 +1536,16 @@ Public Class bStopPayment
                     .AcNo = ChgIncomeAcno
                     .CrDr = CType(EnumClass.CrDrEnum.Credit, EnumClass.TransactionNatureEnum)
                     .AuthorisationTime = Now
-                    If iChgType = Enums.EnumCharges.ChargesEnum.StopPaymentCharges Then
+                    If iChgType = Enums.EnumCharges.ChargesEnum.chgStoppaymentIssue Then
                         .Particulars = "Stop-Pay Charges,Against Acno:" & dblAcNo & ",Against Trans#:" & lgDrNewTranNo
-                    ElseIf iChgType = Enums.EnumCharges.ChargesEnum.StopPaymentReversalCharges Then
+                    ElseIf iChgType = Enums.EnumCharges.ChargesEnum.chgStoppaymentReversal Then
                         .Particulars = "Reversal Charges,Against Acno:" & dblAcNo & ",Against Trans#:" & lgDrNewTranNo
                     End If
                     .TrnProcessType = EnumClass.TransProcessEnum.ProcessByAutoRun
                     tmpbool = .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert)
                     'insert sno in income lekage.
 
-                    If iChgType = Enums.EnumCharges.ChargesEnum.StopPaymentCharges Then
+                    If iChgType = Enums.EnumCharges.ChargesEnum.chgStoppaymentIssue Then
                         AddRecToIncomeLekage(Enums.EnumClass.IncomeLekageModuleEnum.ChequeBookModule, .BranchCode, .TrnDate, .TrnAuto, dblAcNo, ChgIncomeAcno, .CrDr, .Particulars, iChgType, StopPattern, StopSubPattern, SysCalcStopCharges, StopCharges, Amount, 0)
                     Else
                         AddRecToIncomeLekage(Enums.EnumClass.IncomeLekageModuleEnum.ChequeBookModule, .BranchCode, .TrnDate, .TrnAuto, dblAcNo, ChgIncomeAcno, .CrDr, .Particulars, iChgType, RevPattern, RevSubPattern, SysCalcRevCharges, RevCharges, Amount, 0)

@@ -667,9 +667,9 @@ Partial Public Class bVaultTransactions
                     ' Any other option leaves intMultiple at 0. The counts don't change and no
                     ' totals are touched, but ClosingBalance is still recomputed and the row is
                     ' still saved.
-                    If mvarOptionId = VaultTrnOptionID.VLT Then
+                    If mvarOptionId = VaultTrnOptionID.Debit Then
                         intMultiple = -1
-                    ElseIf mvarOptionId = VaultTrnOptionID.Recd Then
+                    ElseIf mvarOptionId = VaultTrnOptionID.Credit Then
                         intMultiple = 1
                     End If
                     ' Example for VLT: a vault C1000 of 10 with a dnUpdateC1000 of 3 becomes 7. No
@@ -779,9 +779,9 @@ Partial Public Class bVaultTransactions
             If objParams.TellerGLAcEntryReqd = 1 Then
 
                 Select Case OptionId
-                    Case VaultTrnOptionID.VLT, VaultTrnOptionID.Recd
+                    Case VaultTrnOptionID.Debit, VaultTrnOptionID.Credit
                         'Updating Teller
-                        If mvarOptionId = VaultTrnOptionID.VLT Then
+                        If mvarOptionId = VaultTrnOptionID.Debit Then
                             MyDailyTrn.CrDr = TransactionNatureEnum.Cr
                         Else
                             MyDailyTrn.CrDr = TransactionNatureEnum.Dr
@@ -879,7 +879,7 @@ Partial Public Class bVaultTransactions
                 If UpdateMode = DataUpdateEnum.Insert Then
                     'we are looking at updating just the vault balances with the amounts here 
                     'Balance must be updated when trn reaches the respective folder
-                    If OptionId = VaultTrnOptionID.VLT OrElse OptionId = VaultTrnOptionID.Recd Then
+                    If OptionId = VaultTrnOptionID.Debit OrElse OptionId = VaultTrnOptionID.Credit Then
                         ' For bank nature 12, 14, 15 or 19, a Recd insert leaves the vault balance
                         ' alone and returns True; UpdateVaultbalanceAuthorised can apply it later.
                         ' A VLT insert, and every VLT or Recd insert for other bank natures,
@@ -891,7 +891,7 @@ Partial Public Class bVaultTransactions
                         Else
                             UpdateBalance = 1
                         End If
-                        If UpdateBalance = 1 And Not OptionId = VaultTrnOptionID.VLT Then
+                        If UpdateBalance = 1 And Not OptionId = VaultTrnOptionID.Debit Then
                             FunctionReturnValue = True
                         Else 'this is required for NCR and Cabinet
                             FunctionReturnValue = UpdateVaultBalances() 'to update the vault balances
@@ -935,10 +935,10 @@ Partial Public Class bVaultTransactions
                 ' VLT becomes Recd, and any other option, Recd included, becomes VLT. Amount and
                 ' all note and coin counts carry over unchanged, so the destination vault moves by
                 ' the same counts in the opposite direction.
-                If mvarOptionId = VaultTrnOptionID.VLT Then
-                    mvarOptionId = VaultTrnOptionID.Recd
+                If mvarOptionId = VaultTrnOptionID.Debit Then
+                    mvarOptionId = VaultTrnOptionID.Credit
                 Else
-                    mvarOptionId = VaultTrnOptionID.VLT
+                    mvarOptionId = VaultTrnOptionID.Debit
                 End If
                 If MyDailyTrn Is Nothing Then MyDailyTrn = New bDailyTransactions
 

@@ -58,7 +58,7 @@ Partial Public Class uCleringTransactions
                     If .GetRecord(objRow("BranchCode"), Remtnode, Branchcode, ChqIndicator, Nothing) = True Then
 
                         '-----This Part is only for Non-NCC Instruments and only when Nature is NCC------
-                        If GetBankNature = BankNature.NCC Then
+                        If GetBankNature = BankNatureEnum.NCC Then
                             objBr = New bControllingBranchMaster
                             If objBr.GetRecord(.recbank) = True Then
                                 ' The pair of postings is made only when the controlling branch
@@ -73,7 +73,7 @@ Partial Public Class uCleringTransactions
                                         .InitTrn()
                                         .AcNo = objRow("Acno")
                                         .CrDr = EnumClass.TransactionNatureEnum.Debit
-                                        .TrnType = EnumTransactionType.Clearing
+                                        .TrnType = TransactionTypesEnum.Clearing
                                         .Amount = objRow("Amount")
                                         .Particulars = objRow("Particulars")
                                         .VoucherType = EnumClass.VoucherTypesEnum.ClearingVoucher
@@ -97,7 +97,7 @@ Partial Public Class uCleringTransactions
                                         ' same amount debited above, so the two saved legs
                                         ' balance.
                                         .CrDr = EnumClass.TransactionNatureEnum.Credit
-                                        .TrnType = EnumTransactionType.Clearing
+                                        .TrnType = TransactionTypesEnum.Clearing
                                         .Amount = objRow("Amount")
                                         .Particulars = objRow("Particulars")
                                         .VoucherType = EnumClass.VoucherTypesEnum.ClearingVoucher

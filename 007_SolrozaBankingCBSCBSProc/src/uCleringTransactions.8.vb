@@ -292,7 +292,7 @@ Partial Public Class uCleringTransactions
                                     ' 60 is posted, and 60 is stored as receivable. When
                                     ' AmountAllowed is 0, nothing is posted.
                                     If Not BalanceAvailForOutRtnChg(AcNo, strRMessage, ReturnCharges, AmountAllowed) Then
-                                        MarkPendingChgForOutRtnChg(BranchCode, AcNo, dtGl, vrActualChargeAmt, ReturnCharges - AmountAllowed, Enums.EnumCharges.ChargesEnum.cgReturnCharge, dtGl, AuthorisationNode, ReturnCharges - AmountAllowed, Supervisor, Supervisor)
+                                        MarkPendingChgForOutRtnChg(BranchCode, AcNo, dtGl, vrActualChargeAmt, ReturnCharges - AmountAllowed, Enums.EnumCharges.ChargesEnum.chgOutwardClearingReturn, dtGl, AuthorisationNode, ReturnCharges - AmountAllowed, Supervisor, Supervisor)
                                         ReturnCharges = AmountAllowed
 
                                         If strRMessage <> "" Then WarningMsg = strRMessage
@@ -325,7 +325,7 @@ Partial Public Class uCleringTransactions
                                     bBalAvlFlag = True
                                 Else
                                     If Not BalanceAvailForOutRtnChg(AcNo, strRMessage, PostReturnCharges, AmountAllowed) Then
-                                        MarkPendingChgForOutRtnChg(BranchCode, AcNo, dtGl, vrPostageChargeAmt, PostReturnCharges - AmountAllowed, Enums.EnumCharges.ChargesEnum.cgReturnPostageCharge, dtGl, AuthorisationNode, PostReturnCharges - AmountAllowed, Supervisor, Supervisor)
+                                        MarkPendingChgForOutRtnChg(BranchCode, AcNo, dtGl, vrPostageChargeAmt, PostReturnCharges - AmountAllowed, Enums.EnumCharges.ChargesEnum.chgOutwardClgReturnPostages, dtGl, AuthorisationNode, PostReturnCharges - AmountAllowed, Supervisor, Supervisor)
                                         PostReturnCharges = AmountAllowed
 
                                         If strRMessage <> "" Then WarningMsg = strRMessage
@@ -342,7 +342,7 @@ Partial Public Class uCleringTransactions
                             End If
 
                             If CorrUpdateSuccess Then
-                                AddRecToIncomeLekage(1, BranchCode, dtGl, lVoucherNo, AcNo, vrPostageChargeAmt, CrDr, Particulars, Enums.EnumCharges.ChargesEnum.cgReturnPostageCharge, strPostageReturnPattern, strPostageReturnSubPattern, vrPostageCharges, PostReturnCharges, Amount, 0)
+                                AddRecToIncomeLekage(1, BranchCode, dtGl, lVoucherNo, AcNo, vrPostageChargeAmt, CrDr, Particulars, Enums.EnumCharges.ChargesEnum.chgOutwardClgReturnPostages, strPostageReturnPattern, strPostageReturnSubPattern, vrPostageCharges, PostReturnCharges, Amount, 0)
                             End If
 
                         End If

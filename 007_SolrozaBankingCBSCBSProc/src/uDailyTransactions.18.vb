@@ -212,7 +212,7 @@ Partial Public Class uDailyTransactions
             End If
 
             'Allow loan amort.schedule in FC account
-            If (GetBankNature() = BankNature.BNTye.FC AndAlso (mvarTrnType = TransactionType.TransactionLoanScheduleChequeDeposit Or mvarTrnType = TransactionType.LoanRecoveryThroughTransfer)) Then
+            If (GetBankNature() = BankNatureEnum.FC AndAlso (mvarTrnType = TransactionType.TransactionLoanScheduleChequeDeposit Or mvarTrnType = TransactionType.LoanRecoveryThroughTransfer)) Then
 
                 flg = True
                 pReason = 0
@@ -260,7 +260,7 @@ Partial Public Class uDailyTransactions
 
                     ' Debits in an FC bank take the total limit from the limit account table. All
                     ' other cases use the drawing power.
-                    If Me.CrDr = TransactionNatureEnum.TransactionNatureDebit AndAlso GetBankNature() = BankNature.BNTye.FC Then
+                    If Me.CrDr = TransactionNatureEnum.TransactionNatureDebit AndAlso GetBankNature() = BankNatureEnum.FC Then
 
 
                         ACTotalLimit = New dLimitAccount().getAcTotalLimit(mvarAcNo, mvarTrnDate, False)
