@@ -1593,7 +1593,7 @@ UpdateBranchLastChqNo:
     ''' Records the unpaid part as a pending charge, then calls MarkDelStatusForPendingCharges for
     ''' pRefNo on this branch and date. The pending message is appended to strAcMsg.
     ''' </summary>
-    Private Function MarkPendingChgForChqBkChg(ByVal pBranchId As Integer, ByVal pAcno As Double, ByVal pTrnDate As Object, ByVal pPLAc As Double, ByVal pChgAmt As Decimal, ByVal pChargesNo As ChargesEnum, ByVal pChgDate As Object, ByVal pEntryNode As Integer, ByVal pPendingAmt As Decimal, ByVal pOpr As Integer, ByVal pSpr As Integer, ByVal pRefNo As Integer, ByRef strAcMsg As String) As Boolean
+    Private Function MarkPendingChgForChqBkChg(ByVal pBranchId As Integer, ByVal pAcno As Double, ByVal pTrnDate As Object, ByVal pPLAc As Double, ByVal pChgAmt As Decimal, ByVal pChargesNo As EnumCharges.ChargesEnum, ByVal pChgDate As Object, ByVal pEntryNode As Integer, ByVal pPendingAmt As Decimal, ByVal pOpr As Integer, ByVal pSpr As Integer, ByVal pRefNo As Integer, ByRef strAcMsg As String) As Boolean
         ''Stores The Pending Chgs for A/c , Can be Called from Chg,Chq,Fund And Security Trn Interaces.
         Dim objPending As bPendingCharges
         Dim objServiceTaxApplyLog As dSTaxApplyLog
@@ -1626,7 +1626,7 @@ UpdateBranchLastChqNo:
     ''' A percentage returns the amount left after the waiver: 200 at 25% gives 150. A flat amount
     ''' replaces that result. With no waiver record, or neither value set, the result is 0.
     ''' </summary>
-    Private Function getWaivedCharges(ByVal dblAcNo As Double, ByVal vTrnDate As Object, ByVal iChgType As ChargesEnum, ByVal crCalcAmount As Decimal) As Decimal
+    Private Function getWaivedCharges(ByVal dblAcNo As Double, ByVal vTrnDate As Object, ByVal iChgType As EnumCharges.ChargesEnum, ByVal crCalcAmount As Decimal) As Decimal
         Dim objChgWaiver As bChargesWaiver
         Try
             objChgWaiver = New bChargesWaiver
