@@ -560,7 +560,7 @@ EIX:
             objBrMaster.GetRecord(BranchCode)
             ' If the branch grade has no record for this account, the grade's record for 0 is
             ' used. Without either, the opening pattern stays empty.
-            blnData = objBrGredephr.GetRecordForBrGradeAcType(objBrMaster.BranchGrade, Me.Item(Acno))
+            blnData = objBrGredephr.GetRecordForBrGradeAcType(objBrMaster.BranchGrade, Me.gAccountType(Acno))
             If blnData = False Then
                 blnData = objBrGredephr.GetRecordForBrGradeAcType(objBrMaster.BranchGrade, 0)
             End If

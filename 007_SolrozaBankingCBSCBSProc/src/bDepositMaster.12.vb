@@ -352,7 +352,7 @@ Partial Public Class bDepositMaster
         Try
             mobjCalender = New dCalender
             WorkingDateTemp = mvarMaturityDate
-            dtHolidayCalender = mobjCalender.OpenDataTable("select * from calender where Branchcode = " & mvarBranchCode & " order by holidaydate ")
+            dtHolidayCalender = mobjCalender.OpenDataTable("select * from calender where Branchcode = " & mvarBranchCode & " order by holidaydate ", Nothing)
             WorkingDateTemp = mvarMaturityDate
             drs = dtHolidayCalender.Select("holidaydate = '" & WorkingDateTemp & "'")
 

@@ -12,7 +12,7 @@ Partial Public Class bDepositMaster
 
 
     Public Function ReverseDailyDepositCorrDetails(ByRef rsHist As DataTable) As Boolean
-        Dim rsD As DailyTransaction
+        Dim rsD As bDailyTransactions
         Dim i As Short
         Dim HistDataRow As DataRow
 

@@ -83,9 +83,9 @@ Partial Public Class bDepositMaster
                                     ' The loan-repay-with-breakup flag only changes the second
                                     ' argument.
                                     If (New dAccountType).GetLoanRepayWithBreakup(CInt(mvarScheme), pCurrencyCode) = 1 Then
-                                        Me.ExInterest = Me(pExInt, 1, 0, False, 0, Nothing, Nothing, 0, CBool(IIf(IntBasedExDayEnum = eIntBasedExDay.NewInterest, True, False)), "")
+                                        Me.ExInterest = Me.ExcessInterestFD(pExInt, 1, 0, False, 0, Nothing, Nothing, 0, CBool(IIf(IntBasedExDayEnum = eIntBasedExDay.NewInterest, True, False)), "")
                                     Else
-                                        Me.ExInterest = Me(pExInt, 0, 0, False, 0, Nothing, Nothing, 0, CBool(IIf(IntBasedExDayEnum = eIntBasedExDay.NewInterest, True, False)), "")
+                                        Me.ExInterest = Me.ExcessInterestFD(pExInt, 0, 0, False, 0, Nothing, Nothing, 0, CBool(IIf(IntBasedExDayEnum = eIntBasedExDay.NewInterest, True, False)), "")
                                     End If
                                 End If
                             End If

@@ -1537,7 +1537,7 @@ Partial Public Class bDepositMaster
         Get
             ' Not stored. It is worked out from mvarAcno on every read, so it always follows the
             ' current Acno and has no setter.
-            AccountType = CBSProc.DepositAccount.AccountType(mvarAcno)
+            AccountType = gAccountType(mvarAcno)
         End Get
     End Property
 
@@ -1659,6 +1659,401 @@ Partial Public Class bDepositMaster
             mvarMaxRate = Value
         End Set
     End Property
+
+#End Region
+
+
+#Region "Record access and deposit calculations"
+
+    ''' <summary>
+    ''' Loads one deposit of an account into this object. It returns False, with ErrorStr set,
+    ''' when no such deposit exists. pIntRateForPremature and pPreMatRate are kept for the
+    ''' premature-rate lookup done while the other properties are filled.
+    ''' </summary>
+    Public Function GetRecord(ByVal AccountID As Double, Optional ByVal SerialNumber As Short = 1, Optional ByRef pTrnFDType As EnumClass.TrnFDOptionEnum = Nothing, _
+    Optional ByVal dt As DataTable = Nothing, Optional ByVal pIntRateForPremature As Short = 0, Optional ByVal pPreMatRate As Single = 0) As Boolean
+        Dim objDeposit As CBSData.dDepositmaster
+        Dim objAccounts As CBSData.dAccounts
+        Try
+            objDeposit = New CBSData.dDepositmaster
+            rsMain = objDeposit.GetRecord(CType(AccountID, Long), SerialNumber)
+            If rsMain.Rows.Count = 0 Then
+                mvarErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0510") & "|"
+                Return False
+            End If
+            mvarIntRateForPremature = pIntRateForPremature
+            mvarPreMatureInterestRate = pPreMatRate
+            FillProperties()
+            If DispAcAlpha = "" Or DispAcCurrency = "" Then
+                objAccounts = New CBSData.dAccounts
+                objAccounts.GetAcAlpha_Name_Currency(Acno, DispAcAlpha, AcName, DispAcCurrency)
+            End If
+            If mvarSchemeNature.ToString.Trim = "" Then
+                mvarSchemeNature = GetSchemeNature(AccountType)
+            End If
+            Return True
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
+        Finally
+            objDeposit = Nothing
+            objAccounts = Nothing
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Saves this deposit. Insert adds a new row, and the data layer gives it the next deposit
+    ''' number of the account, which is copied back to DepositNumber. Any other mode writes the
+    ''' loaded row, recording a change-history entry for each field that changed.
+    ''' </summary>
+    Public Function InsertUpdateRecord(ByRef UpdateMode As EnumClass.DataUpdateEnum) As Boolean
+        Dim objDeposit As CBSData.dDepositmaster
+        Try
+            objDeposit = New CBSData.dDepositmaster
+            If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Insert Then
+                rsMain = objDeposit.GetRecord(CType(Acno, Long), 0)
+                rsMain.Clear()
+                rsMain.Rows.Add(rsMain.NewRow)
+            Else
+                RecordChanges()
+            End If
+            FillRs()
+            InsertUpdateRecord = objDeposit.InsertUpdateRecord(rsMain)
+            If InsertUpdateRecord Then
+                DepositNumber = rsMain.Rows(0).Item("DepositNumber")
+            End If
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", g_modName)
+        Finally
+            objDeposit = Nothing
+        End Try
+    End Function
+
+    Public Function GetList(ByVal AcNo As Double, Optional ByVal GetCloseDeposit As Boolean = False, Optional ByVal IsForMultipleWithdraw As Boolean = False, Optional ByVal IsForLienCancellation As Boolean = False) As DataTable
+        Try
+            Return New CBSData.dDepositmaster().GetList(CType(AcNo, Long), GetCloseDeposit, IsForMultipleWithdraw, IsForLienCancellation)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "GetList", g_modName)
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Rate of an interest pattern for an amount and period as on a date; with
+    ''' iGetPreMatureRate the pattern's premature rate.
+    ''' </summary>
+    Public Function FindRate(ByVal iPattern As Short, ByVal dDate As Date, ByVal dAmount As Decimal, ByVal iMonths As Short, _
+                      ByVal iDays As Short, Optional ByVal iGetPreMatureRate As Boolean = False) As Single
+        Dim objBFDIR As bFDInterestRate
+        Try
+            objBFDIR = New bFDInterestRate
+            FindRate = objBFDIR.GetInterestRate(iPattern, dDate, dAmount, iDays, iMonths, iGetPreMatureRate)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "FindRate", g_modName)
+        Finally
+            objBFDIR = Nothing
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Interest on a deposit for a period. With an instalment amount the recurring-deposit
+    ''' formula is used (instalments carried month by month, 30-day months). Otherwise
+    ''' InterestIndicator 2, or CalculateNonCumm, gives simple interest (months at Rate/1200,
+    ''' days over 365), and any other indicator compounds per interest period (Frequency 2, 3, 4
+    ''' = quarterly, half-yearly, yearly; else monthly). The result is rounded by the branch
+    ''' scheme's round-off (0.01 when none) and is 0 below the minimum interest to pay. With
+    ''' blnIsPassBrActypevalue the given round-off and minimum are used instead of the lookup.
+    ''' </summary>
+    Public Function GetInterest(ByVal vNature As EnumClass.TDNatureEnum, ByVal iActype As Short, ByVal Amount As Decimal, _
+    ByVal iMonths As Short, ByVal iDays As Short, ByVal DepositDate As Date, ByVal MaturityDate As Date, _
+    ByVal Rate As Decimal, ByVal InterestIndicator As Short, ByVal Frequency As Short, ByVal isdiscounted As Boolean, _
+    Optional ByVal InstalmentAmount As Decimal = 0, Optional ByVal CalculateNonCumm As Boolean = False, _
+    Optional ByVal CalcOnRest As Boolean = True, Optional ByVal pCurrencyCode As String = "", _
+    Optional ByVal blnIsPassBrActypevalue As Boolean = False, Optional ByVal sngCreditInterestRoundOff As Single = 0, _
+    Optional ByVal decMinimumInterestToPay As Decimal = 0) As Decimal
+        Dim intFreq As Short
+        Dim dteMaturmonth As Date
+        Dim dtePeriod As Long
+        Dim objAcBr As bAccountTypeBr
+        Dim mRoundOff As Single
+        Dim MiniIntToPay As Decimal
+        Dim prowcount As Short
+        Dim TotalDays As Integer
+        Dim TotalDepSlabArea As Decimal
+        Try
+            dteMaturmonth = DepositDate
+            Select Case Frequency
+                Case 2 : intFreq = 3
+                Case 3 : intFreq = 6
+                Case 4 : intFreq = 12
+                Case Else : intFreq = 1
+            End Select
+
+            If InstalmentAmount > 0 Then
+                Dim tempdeposit As Decimal
+                Dim Mmonths As Short
+                Dim PrinPeriod As Decimal
+                TotalDays = iMonths * 30 + iDays
+                Amount = 0
+                Mmonths = TotalDays \ 30
+                PrinPeriod = ((intFreq * (intFreq + 1)) * InstalmentAmount) / 2
+                For inc As Short = intFreq To Mmonths Step intFreq
+                    TotalDepSlabArea = TotalDepSlabArea + ((Amount * Rate * intFreq) / 1200) + ((PrinPeriod * Rate) / 1200)
+                    Amount = TotalDepSlabArea + (InstalmentAmount * inc)
+                Next
+                Mmonths = (TotalDays - ((TotalDays \ 30 \ intFreq) * 30 * intFreq)) / 30
+                tempdeposit = (Amount * Mmonths) + (((Mmonths * (Mmonths + 1)) * InstalmentAmount) / 2)
+                If Mmonths <> 0 Then
+                    TotalDepSlabArea = TotalDepSlabArea + ((tempdeposit * Rate) / 1200)
+                End If
+            Else
+                If InterestIndicator = 1 Or ((iMonths <> 0) And CalcOnRest = True And InterestIndicator = 2) Then
+                    While DateAdd(DateInterval.Month, (prowcount * intFreq) + intFreq, DepositDate) <= MaturityDate
+                        prowcount = prowcount + 1
+                        dteMaturmonth = DateAdd(DateInterval.Month, prowcount * intFreq, DepositDate)
+                    End While
+                End If
+                dtePeriod = DateDiff(DateInterval.Day, dteMaturmonth, MaturityDate)
+                If dtePeriod < 0 Then dtePeriod = 0
+
+                If (InterestIndicator = 2) Or CalculateNonCumm Then
+                    If Frequency = 1 And isdiscounted Then
+                        ' Monthly discounted interest: the monthly payment of the quarterly
+                        ' compounded yield, for the whole periods and the days beyond them.
+                        Dim PPMT As Double
+                        Dim Irate As Double = Rate
+                        PPMT = (Irate * 1.036) - (Irate / 10)
+                        PPMT = Amount + Irate * PPMT / 3000 * Amount / 100
+                        PPMT = PPMT * ((1 + Irate / 400) ^ 4) - PPMT
+                        TotalDepSlabArea = (Int(Microsoft.VisualBasic.Financial.PPmt(Irate / 1200, 1, 12, 0, -PPMT) * 1000000)) / 1000000
+                        TotalDepSlabArea = (TotalDepSlabArea * prowcount * intFreq) + (((TotalDepSlabArea * dtePeriod) * 12) / 365)
+                    ElseIf CalcOnRest = True Then
+                        TotalDepSlabArea = (Amount * Rate * (iMonths / 1200)) + (Amount * Rate * (iDays / 36500))
+                    Else
+                        TotalDepSlabArea = (Amount * Rate * ((prowcount * intFreq) / 1200)) + (Amount * Rate * (dtePeriod / 36500))
+                    End If
+                Else
+                    TotalDepSlabArea = Amount * ((1 + ((intFreq / 1200) * Rate)) ^ prowcount)
+                    If iDays = 0 Then
+                        dtePeriod = iMonths - (prowcount * intFreq)
+                        If dtePeriod < 0 Then dtePeriod = 0
+                        TotalDepSlabArea = ((TotalDepSlabArea * Rate * dtePeriod) / 1200) + TotalDepSlabArea - Amount
+                    Else
+                        TotalDepSlabArea = ((TotalDepSlabArea * Rate * dtePeriod) / 36500) + TotalDepSlabArea - Amount
+                    End If
+                End If
+            End If
+
+            If blnIsPassBrActypevalue Then
+                mRoundOff = sngCreditInterestRoundOff
+                MiniIntToPay = decMinimumInterestToPay
+            Else
+                objAcBr = New bAccountTypeBr
+                If pCurrencyCode <> "" Then DispAcCurrency = pCurrencyCode
+                If objAcBr.GetRecord(iActype, mvarBranchCode, DispAcCurrency, True) Then
+                    mRoundOff = CSng(objAcBr.CreditInterestRoundOff)
+                    MiniIntToPay = CDec(objAcBr.MinInterestTopay)
+                End If
+                objAcBr = Nothing
+            End If
+            If mRoundOff = 0 Then mRoundOff = 0.01
+            TotalDepSlabArea = AmountRoundOff(TotalDepSlabArea, mRoundOff, False)
+            If TotalDepSlabArea < MiniIntToPay Then TotalDepSlabArea = 0
+            Return TotalDepSlabArea
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "GetInterest", g_modName)
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Maturity value: the principal (the deposit amount, or for a recurring deposit the
+    ''' instalments of the period) plus GetInterest for the period.
+    ''' </summary>
+    Public Function GetMaturity(ByVal vNature As EnumClass.TDNatureEnum, ByVal iActype As Short, ByVal Amount As Decimal, _
+    ByVal iMonths As Short, ByVal iDays As Short, ByVal DepositDate As Date, ByVal MaturityDate As Date, _
+    ByVal Rate As Decimal, ByVal InterestIndicator As Short, ByVal Frequency As Short, ByVal isdiscounted As Boolean, _
+    ByVal InstalmentAmount As Decimal, Optional ByVal pCurrencyCode As String = "", _
+    Optional ByVal CalculateNonCumm As Boolean = False, Optional ByVal CalcOnRest As Boolean = True) As Decimal
+        Dim decPrincipal As Decimal
+        Try
+            If InstalmentAmount > 0 Then
+                decPrincipal = InstalmentAmount * ((iMonths * 30 + iDays) \ 30)
+            Else
+                decPrincipal = Amount
+            End If
+            Return decPrincipal + GetInterest(vNature, iActype, Amount, iMonths, iDays, DepositDate, MaturityDate, Rate, InterestIndicator, _
+                                              Frequency, isdiscounted, InstalmentAmount, CalculateNonCumm, CalcOnRest, pCurrencyCode)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "GetMaturity", g_modName)
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Premature interest on the whole deposit at the premature rate, kept in
+    ''' PreMatureInterest. A recurring deposit earns on its instalments for the months run,
+    ''' plus fixed-deposit interest for the time after the RD period (with instalments still
+    ''' due, only when pRDIntOnEntPrd is 1). Other deposits earn on the deposit amount less part
+    ''' withdrawals for the premature months and days.
+    ''' </summary>
+    Private Sub CalculatePrematureInterest(ByVal pCurrencyCode As String, ByVal pRDIntOnEntPrd As Short)
+        Dim mMaturityDate As Date
+        Dim NewMatDate As Date
+        Dim blnDiscounted As Boolean
+        Dim decInterest As Decimal
+        Try
+            blnDiscounted = Not (IsDBNull(InterestReference) Or InterestReference = 0)
+            mMaturityDate = DateAdd(DateInterval.Month, PreMatureMonths, CDate(DepositDate))
+            If mvarSchemeNature = "R" Then
+                decInterest = GetInterest(EnumClass.TDNatureEnum.RecurringDeposit, AccountType, DepositAmount, PreMatureMonths, 0, CDate(DepositDate), mMaturityDate, _
+                                          CDec(mvarPreMatureInterestRate), mvarInterestIndicator, mvarInterestFrequency, blnDiscounted, mvarInstallmentAmount, False, True, pCurrencyCode)
+                If PreMatureFDMonthsAfterRD <> 0 Or PreMatureDays <> 0 Then
+                    If Not (IsPreMature And mvarDueInstallament > mvarPaidInstallment) Or pRDIntOnEntPrd = 1 Then
+                        NewMatDate = mMaturityDate
+                        mMaturityDate = DateAdd(DateInterval.Day, PreMatureDays, DateAdd(DateInterval.Month, PreMatureFDMonthsAfterRD, NewMatDate))
+                        decInterest = decInterest + GetInterest(EnumClass.TDNatureEnum.FixedDeposit, AccountType, DepositAmount, PreMatureFDMonthsAfterRD, PreMatureDays, NewMatDate, mMaturityDate, _
+                                                                CDec(mvarPreMatureInterestRate), mvarInterestIndicator, mvarInterestFrequency, blnDiscounted, 0, False, True, pCurrencyCode)
+                    End If
+                End If
+            Else
+                mMaturityDate = DateAdd(DateInterval.Day, PreMatureDays, mMaturityDate)
+                decInterest = GetInterest(EnumClass.TDNatureEnum.FixedDeposit, AccountType, DepositAmount - PartWithdrawal, PreMatureMonths, PreMatureDays, CDate(DepositDate), mMaturityDate, _
+                                          CDec(mvarPreMatureInterestRate), mvarInterestIndicator, mvarInterestFrequency, blnDiscounted, 0, PrematureCompoundedreq, CalcInterestOnIntRest, pCurrencyCode)
+            End If
+            mvarPreMatureInterest = decInterest
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "CalculatePrematureInterest", g_modName)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Late-instalment charges of a recurring deposit: with instalments due and unpaid and the
+    ''' instalment due date before the working date, the penal pattern's charge for the days late
+    ''' on the unpaid instalments. Otherwise 0.
+    ''' </summary>
+    Private Sub CalculateLateInstallmentCharges()
+        Dim intLateDays As Short
+        Try
+            mvarLateInstallmentCharges = 0
+            If mvarDueInstallament > mvarPaidInstallment AndAlso IsDate(mvarInstallmentDueDate) Then
+                If CDate(mvarInstallmentDueDate) < CDate(WorkingDate) Then
+                    intLateDays = DateDiff(DateInterval.Day, CDate(mvarInstallmentDueDate), CDate(WorkingDate))
+                    mvarLateInstallmentCharges = GetRDPenalCharges(mvarAcno, intLateDays, mvarInstallmentAmount * (mvarDueInstallament - mvarPaidInstallment), CStr(mvarPenalPattern), "")
+                End If
+            End If
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "CalculateLateInstallmentCharges", g_modName)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The branch (pBrCode, or the deposit's own branch when -1) must exist and not be locked.
+    ''' Each failure appends a message to ErrorStr.
+    ''' </summary>
+    Private Function isValidGeneral(Optional ByVal pBrCode As Integer = -1) As Boolean
+        Dim lBrMaster As bBranchMaster
+        Try
+            If pBrCode = -1 Then pBrCode = mvarBranchCode
+            lBrMaster = New bBranchMaster
+            isValidGeneral = True
+            If lBrMaster.GetRecord(pBrCode) Then
+                If lBrMaster.SystemLock = 1 Then
+                    isValidGeneral = False
+                    mvarErrorStr = mvarErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0130") & "|"
+                End If
+            Else
+                isValidGeneral = False
+                mvarErrorStr = mvarErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0131") & "|"
+            End If
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "isValidGeneral", g_modName)
+        Finally
+            lBrMaster = Nothing
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' A recurring-deposit instalment needs a live recurring deposit (scheme nature "R", not
+    ''' closed) on a valid branch.
+    ''' </summary>
+    Public Function IsValidForRecurringInstalment() As Boolean
+        Try
+            mvarErrorStr = ""
+            IsValidForRecurringInstalment = isValidGeneral()
+            If Trim(mvarSchemeNature) <> "R" Then
+                mvarErrorStr = mvarErrorStr & "Deposit is not a recurring deposit|"
+                IsValidForRecurringInstalment = False
+            End If
+            If mvarStatus = 9 Then
+                mvarErrorStr = mvarErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0546") & "|"
+                IsValidForRecurringInstalment = False
+            End If
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "IsValidForRecurringInstalment", g_modName)
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Interest can be paid on a live deposit (not closed) on a valid branch whose receipt is not
+    ''' in custody and which has no other interest payment waiting in the queue (pAuto is the
+    ''' transaction being entered, left out of that check).
+    ''' </summary>
+    Public Function IsValidForInterestPayment(ByVal pAuto As Object) As Boolean
+        Dim objdDailyTransaction As CBSData.dDailytransactions
+        Try
+            mvarErrorStr = ""
+            IsValidForInterestPayment = isValidGeneral()
+            If mvarStatus = 9 Then
+                mvarErrorStr = mvarErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0546") & "|"
+                IsValidForInterestPayment = False
+            End If
+            If ReceiptInCustody = 1 Then
+                mvarErrorStr = mvarErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0526") & "|"
+                IsValidForInterestPayment = False
+            End If
+            If Val(pAuto & "") <> 0 Then
+                objdDailyTransaction = New CBSData.dDailytransactions
+                If objdDailyTransaction.IsTransactionAlreadyInQueue(mvarAcno, mvarDepositNumber, VoucherTypesEnum.Term_Deposit_Interest_Payment, CInt(Val(pAuto & ""))) Then
+                    mvarErrorStr = mvarErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0527") & "|"
+                    IsValidForInterestPayment = False
+                End If
+            End If
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "IsValidForInterestPayment", g_modName)
+        Finally
+            objdDailyTransaction = Nothing
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' A part withdrawal needs a live, non-recurring deposit on a valid branch whose receipt is
+    ''' not in custody, of a scheme found in the account types for pCurrencyCode.
+    ''' </summary>
+    Public Function IsValidForPartWithdrawal(ByVal pCurrencyCode As String) As Boolean
+        Dim objAccountType As bAccountType
+        Try
+            mvarErrorStr = ""
+            IsValidForPartWithdrawal = isValidGeneral()
+            If mvarStatus = 9 Then
+                mvarErrorStr = mvarErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0546") & "|"
+                IsValidForPartWithdrawal = False
+            End If
+            If ReceiptInCustody = 1 Then
+                mvarErrorStr = mvarErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0526") & "|"
+                IsValidForPartWithdrawal = False
+            End If
+            If Trim(mvarSchemeNature) = "R" Then
+                mvarErrorStr = mvarErrorStr & "Part withdrawal is not allowed on a recurring deposit|"
+                IsValidForPartWithdrawal = False
+            End If
+            objAccountType = New bAccountType
+            If Not objAccountType.GetRecord(Scheme, pCurrencyCode) Then
+                mvarErrorStr = mvarErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0577") & "|"
+                IsValidForPartWithdrawal = False
+            End If
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "IsValidForPartWithdrawal", g_modName)
+        Finally
+            objAccountType = Nothing
+        End Try
+    End Function
 
 #End Region
 

@@ -73,7 +73,7 @@ Partial Public Class bFDInterest
     End Function
 
     Function FindRate(ByVal iPattern As Short, ByVal dDate As Date, ByVal dAmount As Decimal, ByVal iMonths As Short,
-                      ByVal iDays As Short, ByVal iGetPreMatureRate As Boolean) As Single
+                      ByVal iDays As Short, Optional ByVal iGetPreMatureRate As Boolean = False) As Single
         Dim objBFDIR As bFDInterestRate = New bFDInterestRate
         Try
             objBFDIR = New bFDInterestRate

@@ -17,7 +17,7 @@ Partial Public Class bFDInterest
     ''' set from the amount actually distributed.
     ''' </summary>
     Private Function PostForCummPartyApplyForCloseAc(ByVal pAcNo As Double, ByVal pCurAmt As Decimal, _
-    ByVal pBrCode As Integer, ByVal pIsTDSEntry As Short, Optional ByVal pIsForNonCum As Boolean = False, Optional ByVal pIsForLastInt As Boolean = False, _
+    ByVal pBrCode As Integer, Optional ByVal pIsTDSEntry As Short = 0, Optional ByVal pIsForNonCum As Boolean = False, Optional ByVal pIsForLastInt As Boolean = False, _
     Optional ByVal pCurAmtOverInt As Decimal = 0, Optional ByVal pCurTaxAmt As Decimal = 0, Optional ByVal pIsPayThroughECS As Boolean = False, _
     Optional ByVal bECSClientRefno As Integer = 0, Optional ByVal pCloseAcNo As Double = 0 _
         , Optional ByVal pCloseDepNo As Integer = 0) As Boolean

@@ -16,7 +16,7 @@ Partial Public Class bFDInterest
     ''' below.
     ''' </summary>
     Private Function PostForCummPartyApplyNew(ByVal pAcNo As Double, ByVal pCurAmt As Decimal, ByVal pBrCode As Integer, _
-                                      ByVal pIsTDSEntry As Short, Optional ByVal pIsForNonCum As Boolean = False, Optional ByVal pIsForLastInt As Boolean = False, Optional ByVal pCurAmtOverInt As Decimal = 0, _
+                                      Optional ByVal pIsTDSEntry As Short = 0, Optional ByVal pIsForNonCum As Boolean = False, Optional ByVal pIsForLastInt As Boolean = False, Optional ByVal pCurAmtOverInt As Decimal = 0, _
                                       Optional ByVal pCurTaxAmt As Decimal = 0.0, Optional ByVal pIsPayThroughECS As Boolean = False, Optional ByVal bECSClientRefno As Integer = 0, _
                                       Optional ByRef mRecoverableint As Double = 0.0, Optional ByVal mIsLienAc As Boolean = False) As Boolean
         Dim mPartyGLAcno As Double

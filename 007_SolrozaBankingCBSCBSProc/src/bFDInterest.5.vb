@@ -505,7 +505,7 @@ Partial Public Class bFDInterest
                             End If
                         End If
                         .CrDr = EnumClass.TransactionNatureEnum.Credit
-                        .Particulars = " Agg. Trsf. of Interest from AcNo. -  :" & vAcPaid & " for Branch " & pBrCode & " A/c Type : " & Item(objDeposit.Acno)
+                        .Particulars = " Agg. Trsf. of Interest from AcNo. -  :" & vAcPaid & " for Branch " & pBrCode & " A/c Type : " & gAccountType(objDeposit.Acno)
                         .TrnProcessType = EnumClass.TransProcessEnum.ForFDInterestProvision
                         If vlngDailyScrollId <> 0 Then
                             .ScrollID = vlngDailyScrollId

@@ -75,7 +75,7 @@ Partial Public Class bFDInterest
         End Try
     End Function
 
-    Public Function Maturity(ByVal tamt As Decimal, ByVal PrMon As Short, ByVal prday As Short, ByVal ddat As Date, ByVal mdat As Date, ByVal Rate_Renamed As Decimal, ByVal IIc As Short, ByVal Freq As Short, ByVal IRef As Short, ByVal iamt As Decimal, Optional ByRef IsLastIntPay As Boolean = False, Optional ByVal IsForFirstTime As Boolean = False, Optional ByVal blnIsPassBrActypevalue As Boolean = False, Optional ByVal sngCreditInterestRoundOff As Single = 0, Optional ByVal decMinimumInterestToPay As Decimal = 0D) As Double
+    Public Function Maturity(ByVal tamt As Decimal, ByVal PrMon As Short, ByVal prday As Short, ByVal ddat As Date, ByVal mdat As Date, ByVal Rate_Renamed As Decimal, ByVal IIc As Short, ByVal Freq As Short, ByVal IRef As Short, Optional ByVal iamt As Decimal = 0, Optional ByRef IsLastIntPay As Boolean = False, Optional ByVal IsForFirstTime As Boolean = False, Optional ByVal blnIsPassBrActypevalue As Boolean = False, Optional ByVal sngCreditInterestRoundOff As Single = 0, Optional ByVal decMinimumInterestToPay As Decimal = 0D) As Double
         Try
             ' On or after the maturity date, GetInterest is used only at day-begin for bank nature
             ' 19 with banking method 1, or for a flexi scheme with part withdrawals. Every other

@@ -109,7 +109,7 @@ NextData:
 			dtNewDate.UpdatePendingCharges()
 			PendingChargesAtCredit = True
 		Catch ex As Exception
-			Throw LANVOVEXError(ex, "PendingChargesAtCredit")
+			Throw LANVOVEXError(ex, "PendingChargesAtCredit", g_modName)
 		Finally
 			objBankParameters = Nothing
 		End Try
@@ -137,7 +137,7 @@ NextData:
 			RemiterName = ""
 			SUBTRCODE = ""
 		Catch ex As Exception
-			Throw LANVOVEXError(ex, "TrnFieldINI")
+			Throw LANVOVEXError(ex, "TrnFieldINI", g_modName)
 		End Try
 
 	End Sub
