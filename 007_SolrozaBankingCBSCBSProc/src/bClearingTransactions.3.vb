@@ -205,7 +205,7 @@ Partial Public Class bClearingTransactions : Inherits BusinessCommon
                 ' the caller set, and all others start Active.
                 CrDr = CRDRENUM.DEBIT
                 If Not TrnType = ClearingTypeEnum.Instruments_Credit Then
-                    Status = TrnStatusenum.Active
+                    Status = TransactionStatusEnum.Active
                 End If
                 ' Set again because GetRecord takes TrnDate ByRef and may refill the
                 ' properties, and the saved row must carry the working date.
@@ -221,7 +221,7 @@ Partial Public Class bClearingTransactions : Inherits BusinessCommon
 
                 ' An authorised entry is taken to be in the account currency at rate 1, so
                 ' CurrencyAmount equals Amount.
-                If mvarAuthorised = TrnAuthEnum.Authorised Then
+                If mvarAuthorised = AuthorisationStatusEnum.Authorised Then
                     mvarCurrencyCode = mAcCurrencyCode
                     mvarCurrencyAmount = mvarAmount
                     mvarCurrencyRate = 1
@@ -263,11 +263,11 @@ Partial Public Class bClearingTransactions : Inherits BusinessCommon
             End If
             'Changes by End User
             If blnPass = True And blnReject = False Then
-                Authorised = TrnAuthEnum.Authorised
+                Authorised = AuthorisationStatusEnum.Authorised
                 AuthorisationTime = Now()
             ElseIf blnReject = True And blnPass = False Then
-                Status = TrnStatusenum.Delete
-                Authorised = TrnAuthEnum.Authorised
+                Status = TransactionStatusEnum.Delete
+                Authorised = AuthorisationStatusEnum.Authorised
                 CorrectionTime = Now()
             End If
 

@@ -898,7 +898,7 @@ Public Class bConstituentBank
                 Authorised = 1
                 Supervisor = pnSpr
                 AuthorisationDate = CurrDate
-                Status = ProductStatusEnum.Authorised
+                Status = StatusEnum.Authorised
                 If pntPassReject = EnumClass.TransactionPassRejectEnum.Pass Then
                     If InsertUpdateRecord(EnumClass.DataUpdateEnum.Update) Then
                         PassReject = True
@@ -906,7 +906,7 @@ Public Class bConstituentBank
                 ElseIf pntPassReject = EnumClass.TransactionPassRejectEnum.Reject Then
                     ' Replaces the Authorised status set above. The other reject fields stay
                     ' as set.
-                    Status = ProductStatusEnum.Rejected
+                    Status = StatusEnum.Rejected
                     If InsertUpdateRecord(EnumClass.DataUpdateEnum.Update) Then
                         PassReject = True
                     End If

@@ -25,7 +25,7 @@ Partial Public Class bDailyTransactions
                 iScrollID = CInt(dtBalances.Rows(0)("ScrollID"))
             End If
             'Deleting Tax VchNo 
-            dtBalances = dclsTrn.GetRecByScrollIdAndCrDr(ScrollID, BranchCode, ECrDrIndicator.Debit, EnumClass.VoucherTypesEnum.Cash, EnumClass.ModuleTypesEnum.eOtherPayments)
+            dtBalances = dclsTrn.GetRecByScrollIdAndCrDr(ScrollID, BranchCode, CrDrEnum.Debit, EnumClass.VoucherTypesEnum.Cash, EnumClass.ModuleTypesEnum.eOtherPayments)
 
             ' With no other-payment cash debit in the scroll, the result is False. The
             ' withholding-tax step below still runs, and this flag only reports that no voucher
@@ -46,7 +46,7 @@ Partial Public Class bDailyTransactions
                     ' After GetRecord, this TrnAuto is the one the record now holds. It is saved
                     ' as OthPayCrAuto, alongside OthPayDrAuto set from the deleted transaction.
                     OthPayCrAuto = TrnAuto
-                    Status = ETransactionStatus.Authorized
+                    Status = AuthorisationStatusEnum.Authorised
                     InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                 Else
                     IsSuccess = False
@@ -58,7 +58,7 @@ Partial Public Class bDailyTransactions
             ' minus the previous TDS amount. For example, an amount of 1000 with a TDS of 100
             ' selects the withholding-tax row with Amount 900.
             If _BankNature = EnumClass.BankNatureEnum.eBUDDHIST Then
-                dtBalances = dclsTrn.GetRecByScrollIdAndCrDr(ScrollID, BranchCode, ECrDrIndicator.Debit, EnumClass.VoucherTypesEnum.Cash, EnumClass.ModuleTypesEnum.eWITHHOLDING_TAX)
+                dtBalances = dclsTrn.GetRecByScrollIdAndCrDr(ScrollID, BranchCode, CrDrEnum.Debit, EnumClass.VoucherTypesEnum.Cash, EnumClass.ModuleTypesEnum.eWITHHOLDING_TAX)
                 If Not dtBalances Is Nothing AndAlso dtBalances.Rows.Count <> 0 Then
                     Dim oRows() As DataRow
                     ' Only the first row with an exactly equal amount is taken; if there is no
@@ -68,7 +68,7 @@ Partial Public Class bDailyTransactions
                         ioth = oRows(0)("Auto")
                         iCurrentTrnAuto = TrnAuto
                         If GetRecord(BranchCode, TrnDate, ioth, Nothing, Nothing) Then
-                            Status = ETransactionStatus.Authorized
+                            Status = AuthorisationStatusEnum.Authorised
                             InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                         End If
                     End If

@@ -122,15 +122,15 @@ Partial Public Class bFDInterest
                         If EndDate = False Then GoTo NextIn Else datae = pEndDt
                     End If
 
-                    If objDeposit.InstallmentFrequency = PeriodType.Monthly Then
+                    If objDeposit.InstallmentFrequency = DepositInterestFrequencyEnum.Monthly Then
                         ' Counts months since the deposit date, including the current one. A
                         ' January deposit gives 4 in April.
                         NoOfMonths = DateDiff(DateInterval.Month, (objDeposit.DepositDate), datew) + 1
-                    ElseIf objDeposit.InstallmentFrequency = PeriodType.Quarterly Then
+                    ElseIf objDeposit.InstallmentFrequency = DepositInterestFrequencyEnum.Quarterly Then
                         NoOfMonths = DateDiff(DateInterval.Month, (objDeposit.DepositDate), datew) + 1
                         ' Assigning to an Integer rounds half to even, so 5 months gives 2.
                         NoOfMonths = NoOfMonths / 2
-                    ElseIf objDeposit.InstallmentFrequency = PeriodType.HalfYearly Then
+                    ElseIf objDeposit.InstallmentFrequency = DepositInterestFrequencyEnum.HalfYearly Then
                         NoOfMonths = NoOfMonths / 3
                     End If
 
@@ -381,12 +381,12 @@ NextIn:
                         If EndDate = False Then GoTo NextIn Else datae = pEndDt
                     End If
 
-                    If objDeposit.InstallmentFrequency = PeriodType.Monthly Then
+                    If objDeposit.InstallmentFrequency = DepositInterestFrequencyEnum.Monthly Then
                         NoOfMonths = DateDiff(DateInterval.Month, (objDeposit.DepositDate), datew) + 1
-                    ElseIf objDeposit.InstallmentFrequency = PeriodType.Quarterly Then
+                    ElseIf objDeposit.InstallmentFrequency = DepositInterestFrequencyEnum.Quarterly Then
                         NoOfMonths = DateDiff(DateInterval.Month, (objDeposit.DepositDate), datew) + 1
                         NoOfMonths = NoOfMonths / 2
-                    ElseIf objDeposit.InstallmentFrequency = PeriodType.HalfYearly Then
+                    ElseIf objDeposit.InstallmentFrequency = DepositInterestFrequencyEnum.HalfYearly Then
                         NoOfMonths = NoOfMonths / 3
                     End If
 
