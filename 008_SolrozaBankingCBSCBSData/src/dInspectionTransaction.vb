@@ -108,6 +108,25 @@ Public Class dInspectionTransaction
         End Try
     End Function
 
+    ''' <summary>
+    ''' Live limits of the branch and account ranges (both ends included) that the inspection
+    ''' schedule is generated for, with their inspection frequency, last inspection and sanction date.
+    ''' </summary>
+    Public Function GetInspectionGenerateRecord(ByVal pFBranchCode As Integer, ByVal pTBranchCode As Integer, ByVal pFAcno As Double, ByVal pTAcno As Double) As DataTable
+        Try
+            Dim cmd As DbCommand = GetDataCommand("SELECT Acno,BranchCode,LimitNumber,CustCrLineNo,InspFreq,InspDate,SanctionDate FROM LimitAccount" & _
+                                                  " WHERE BranchCode BETWEEN @FBranch AND @TBranch AND Acno BETWEEN @FAcno AND @TAcno AND " & _
+                                                  GetIsNullForSQL() & "(Status,0)<>9 ORDER BY BranchCode,Acno,LimitNumber")
+            cmd.Parameters.Add(GetDBParameter(cmd, "@FBranch", System.Data.DbType.Int32, pFBranchCode))
+            cmd.Parameters.Add(GetDBParameter(cmd, "@TBranch", System.Data.DbType.Int32, pTBranchCode))
+            cmd.Parameters.Add(GetDBParameter(cmd, "@FAcno", System.Data.DbType.Double, pFAcno))
+            cmd.Parameters.Add(GetDBParameter(cmd, "@TAcno", System.Data.DbType.Double, pTAcno))
+            Return OpenCommandTable(cmd)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "GetInspectionGenerateRecord", gModuleName)
+        End Try
+    End Function
+
     Private Function CountOf(ByVal cmd As DbCommand) As Integer
         Try
             Dim o As Object = cmd.ExecuteScalar()
