@@ -386,4 +386,35 @@ Partial Public Class bChargeCalc
             Throw LANVOVEXError(ex, "FindMinBalCharges", gModuleName)
         End Try
     End Function
+    ' Plain form, after FindMinBalCharges: the sweep charge ("A", code 172) or reverse sweep
+    ' charge ("R", code 173) of one account as on the working date. With no account given in
+    ' pSweepTo, the charge's PL account is returned there.
+    Public Function SweepCharges(ByVal pAcNo As Double, ByVal pSweepType As String, ByRef pSweepTo As Double) As Decimal
+        Dim lChargeNo As EnumCharges.ChargesEnum
+        Try
+            If pSweepType = "R" Then
+                lChargeNo = EnumCharges.ChargesEnum.chgSweepReverseCharges
+            Else
+                lChargeNo = EnumCharges.ChargesEnum.chgSweepCharges
+            End If
+            With Me
+                .StartAcType = CInt(Mid(CStr(pAcNo), 5, 3))
+                .EndAcType = CInt(Mid(CStr(pAcNo), 5, 3))
+                .StartBranch = CInt(Mid(CStr(pAcNo), 1, 4))
+                .EndBranch = CInt(Mid(CStr(pAcNo), 1, 4))
+                .StartChargeNo = lChargeNo
+                .EndChargeNo = lChargeNo
+                .ApplyDate = FetchWorkingDate(gBranchCode(pAcNo))
+                .Startdate = .ApplyDate
+                .EndDate = .ApplyDate
+                .IsCalForPeriodical = 0
+                mvarChgForAcNo = 0
+                .fCalculateChargesForPeriod(pAcNo, True, Nothing, Nothing)
+                If pSweepTo = 0 Then pSweepTo = GetPlAcNoForChg(lChargeNo, pAcNo)
+                SweepCharges = mvarChgForAcNo
+            End With
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "SweepCharges", gModuleName)
+        End Try
+    End Function
 End Class

@@ -112,9 +112,9 @@ Partial Public Class bNewDate
                         ' Remittance and pay order rows are written only after the posting,
                         ' because they carry its TrnAuto.
                         .RemitDetails.AutoID = .TrnAuto
-                        .RemitDetails.InsertUpdateRecord()
+                        .RemitDetails.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                         .PayOrderDetails.Auto_Renamed = .TrnAuto
-                        .PayOrderDetails.InsertUpdateRecord()
+                        .PayOrderDetails.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                     End If
                 End If
                 ' The scroll and TD batch numbers assigned by this posting are kept in the fields,
