@@ -1476,7 +1476,7 @@ UpdateBranchLastChqNo:
                         .ActualCharge = crActualAmt
                         .Particulars = "Cheque Book Isssue Charges:Acno #" & dblAcNo
                         .VoucherType = VoucherTypesEnum.enuPL_ChargesVoucher
-                        .VoucherTakenFrom = gACModuleCode 'iGL global const
+                        .VoucherTakenFrom = ModuleTypesEnum.PostageCharges 'iGL global const (as bChequeBookStockTrnHO)
                         .InsertUpdateRecord(DataUpdateEnum.Insert)
                         VoucherGenMsg = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0264"), .TrnAuto, crChgAmt) & "|"
                         ' TrnAuto is reset to 0 so the next InsertUpdateRecord writes a new debit
@@ -1523,7 +1523,7 @@ UpdateBranchLastChqNo:
                 .TrnType = 6
                 .Amount = pChgAmt
                 .VoucherType = VoucherTypesEnum.enuPL_ChargesVoucher
-                .VoucherTakenFrom = gACModuleCode 'iGL global const
+                .VoucherTakenFrom = ModuleTypesEnum.PostageCharges 'iGL global const (as bChequeBookStockTrnHO)
                 .ChequeDate = vWorkingDate
                 .ChequeNumber = 0
                 .CrDr = TransactionNatureEnum.Debit
@@ -2248,7 +2248,7 @@ UpdateBranchLastChqNo:
                         .ActualCharge = crActualAmt
                         .Particulars = "Cheque Book Postage Charges:Acno #" & dblAcNo
                         .VoucherType = VoucherTypesEnum.enuPL_ChargesVoucher
-                        .VoucherTakenFrom = gACModuleCode 'iGL global const
+                        .VoucherTakenFrom = ModuleTypesEnum.PostageCharges 'iGL global const (as bChequeBookStockTrnHO)
                         ' Batch and scroll come from the last GenerateChargesVouchers call on this
                         ' instance. If that call posted nothing (zero charge, no P&L account or no
                         ' usable balance), they hold whatever an earlier call left, or 0 on a new
