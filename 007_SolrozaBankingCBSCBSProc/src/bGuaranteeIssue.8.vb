@@ -503,5 +503,51 @@ ChargesDone:
     End Function
 
 #End Region
-
+    ' Plain form (the code shows no fuller one): the contra pair of PostAcEntriesONBGCancel the
+    ' other way round. On issue the asset control account takes CrDr 6 and the liability control
+    ' account CrDr 3, both for Amount, on the branch working date.
+    Private Function PostAcEntriesOnBGIssue() As Boolean
+        Dim oTxn As New bDailyTransactions
+        Dim oGtCtrl As New bGuaranteeCtrl
+        Dim lAcNo As Double
+        Dim lCrDr As Short
+        Try
+            If Not oGtCtrl.GetRecord(Me.VoucherType, GetRecordConditionEnum.ConFetch, GetRecordReasonEnum.ConForEdit, Nothing) Then
+                ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0743") & "|"
+                Return False
+            End If
+            For Each lAcNo In New Double() {oGtCtrl.AssetAcNo, oGtCtrl.LiabilityAcNo}
+                lCrDr = IIf(lAcNo = oGtCtrl.AssetAcNo, 6, 3)
+                With oTxn
+                    .TrnProcessType = 5
+                    .AcNo = lAcNo
+                    .BranchCode = Me.BranchCode
+                    .TrnDate = FetchWorkingDate(Me.BranchCode)
+                    .TrnType = 3
+                    .CrDr = lCrDr
+                    .Particulars = " Contra for BG Issue Against " & AcNo
+                    .SystemGenerated = 1
+                    .OperatorID = Operator_Renamed
+                    .Supervisor = Supervisor
+                    .Amount = Amount
+                    .EntryNode = EntryNode
+                    .EntryTime = Now
+                    .VoucherTakenFrom = ModuleTypesEnum.BankGuarantee
+                    .VoucherType = VoucherTypesEnum.Savings
+                    .PrintImmediate = 1
+                    .CurrencyCode = pCurrencyCode
+                    If Not .IsValid OrElse Not .InsertUpdateRecord(DataUpdateEnum.Insert) Then
+                        ErrorStr = ErrorStr & oTxn.ErrorStr
+                        Return False
+                    End If
+                    If lCrDr = 6 Then AssetVchRecNo = .TrnAuto Else LiabilityVchRecNo = .TrnAuto
+                    vScrollId = .ScrollID
+                    FlashMsg = FlashMsg & String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0744"), .AcNo, .Amount, .TrnAuto) & "|"
+                End With
+            Next
+            Return True
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "PostAcEntriesOnBGIssue", g_modName)
+        End Try
+    End Function
 End Class

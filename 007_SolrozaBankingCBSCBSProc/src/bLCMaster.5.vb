@@ -5,6 +5,62 @@ Partial Public Class bLCMaster
 #Region "Properties"
 #End Region
 
+#Region "VoucherPosting"
+    ' Plain form (the code shows no fuller one): the contingent pair on the LC control GLs of the
+    ' LC's currency, as bIBC posts for bills. Opening debits the asset and credits the liability
+    ' control GL by Amount; an amendment does so by DAmount (reversed when DAmount is negative); a
+    ' cancellation reverses RemAmount. Other modules post nothing. With pOnlyValidate nothing is
+    ' inserted.
+    Private Function VoucherPosting(ByVal pBranchId As Integer, ByVal pModuleId As LC_Module_Type, ByVal pLCTable As DataTable, ByVal pOnlyValidate As Boolean, ByVal pOperatorId As Integer, ByVal pTerminalId As Integer, ByRef mErrorStr As String) As Boolean
+        Dim objLCTran As New bDailyTransactions
+        Dim objLCMasterData As New dLCMaster
+        Dim mLcControlTable As DataTable
+        Dim drLC As DataRow = pLCTable.Rows(0)
+        Dim mAmount As Double
+        Dim mAssetCrDr As TransactionNatureEnum = TransactionNatureEnum.DrDebit
+        Dim mLiabilityCrDr As TransactionNatureEnum = TransactionNatureEnum.CrCredit
+        Dim mRemarks As String
+        Dim mTDBatchNumber As Integer
+        Dim mScrollID As Integer
+        Try
+            Select Case pModuleId
+                Case LC_Module_Type.LC_Account_Open
+                    mAmount = IIf(IsNumeric(drLC("Amount")), drLC("Amount"), 0)
+                Case LC_Module_Type.LC_Amendment
+                    mAmount = IIf(IsNumeric(drLC("DAmount")), drLC("DAmount"), 0)
+                Case LC_Module_Type.LC_Cancellation
+                    mAmount = -IIf(IsNumeric(drLC("RemAmount")), drLC("RemAmount"), 0)
+                Case Else
+                    Return True
+            End Select
+            If mAmount = 0 Then Return True
+            If mAmount < 0 Then
+                mAmount = -mAmount
+                mAssetCrDr = TransactionNatureEnum.CrCredit
+                mLiabilityCrDr = TransactionNatureEnum.DrDebit
+            End If
+            mRemarks = "LC No. " & drLC("LCNo")
+            mLcControlTable = objLCMasterData.GetLcControl(drLC("CurrencyCode") & "")
+            If mLcControlTable.Rows.Count = 0 Then
+                mErrorStr = mErrorStr & "LC control not defined for currency " & drLC("CurrencyCode")
+                Return False
+            End If
+            With mLcControlTable.Rows(0)
+                If Not VoucherGeneration(objLCTran, pBranchId, IIf(IsDBNull(.Item("ContralAssetGLAcNo")), 0, .Item("ContralAssetGLAcNo")), IIf(IsDBNull(.Item("AssetType")), 0, .Item("AssetType")), IIf(IsDBNull(.Item("AssetLedger")), 0, .Item("AssetLedger")), mAmount, mAssetCrDr, mRemarks, pOperatorId, pTerminalId, mErrorStr, mTDBatchNumber, mScrollID, pOnlyValidate) Then
+                    Return False
+                End If
+                objLCTran = New bDailyTransactions
+                If Not VoucherGeneration(objLCTran, pBranchId, IIf(IsDBNull(.Item("ContraLiabilityGLAcNo")), 0, .Item("ContraLiabilityGLAcNo")), IIf(IsDBNull(.Item("LiabilityType")), 0, .Item("LiabilityType")), IIf(IsDBNull(.Item("LiabilityLedger")), 0, .Item("LiabilityLedger")), mAmount, mLiabilityCrDr, mRemarks, pOperatorId, pTerminalId, mErrorStr, mTDBatchNumber, mScrollID, pOnlyValidate) Then
+                    Return False
+                End If
+            End With
+            Return True
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "VoucherPosting", gModuleName)
+        End Try
+    End Function
+#End Region
+
 #Region "VoucherGeneration"
     ''' <summary>
     ''' Fills and validates one system-generated voucher on objDaily, inserting it unless
