@@ -380,7 +380,7 @@ Public Class bAdvanceCheques
 					' The cheque number must belong to a cheque book of the debit account at
 					' this branch. Issued, verifying and received cheques pass; lost, posted
 					' and any other status are rejected.
-					If objChqBk.GetRecordForTransaction(BranchCode, DebitAccount, ChequeNo) Then
+					If objChqBk.GetRecordForTransaction(BranchCode, DebitAccount, ChequeNo, "") Then
 						Select Case objChqBk.Status(ChequeNo)
 							Case ChequeBookStatusEnum.ChequeLost
 								ErrorStr &= GetBusinessMessage(BusinessResource.CommonResource, "Msg0018") & "|"

@@ -864,7 +864,7 @@ LineError:
             If InsReqd(Me.SecurityCode) = True Then mIsInsuranceReq = True
 
             mySecurityDetailsColl = MySecDtlsColl
-            mySecurityDetailsColl.GetRecords(Me.Acno, Me.LimitNumber)
+            mySecurityDetailsColl.GetRecords(Me.Acno, Me.LimitNumber, False, False)
 
             If mySecurityDetailsColl.Count = 0 Then
                 ErrorStr = GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0959") '"No Details of the security provided against the limit."
@@ -1082,7 +1082,7 @@ ExitProc:
             crTotalDp = 0
             Dim colDtls As bSecurityDetailsColl = MySecDtlsColl
             ' Reloads the rows into MySecDtlsColl, which must be set before this is called.
-            colDtls.GetRecords(Acno, LimitNumber)
+            colDtls.GetRecords(Acno, LimitNumber, False, False)
             ' With no security rows, StockValue and DrawingPower keep their previous values.
             If colDtls.Count = 0 Then
                 ErrorStr = GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0959") '"No Details of the security provided against the limit."

@@ -360,7 +360,7 @@ Public Class bStaffSalary
             ' A new record loads the table through a lookup with account 0 and file type 0 so the
             ' table carries the column layout. FillRs writes into Rows(0), so the added row
             ' becomes row 0 only when this lookup returns no rows.
-            If rsMain Is Nothing OrElse UpdateMode = DataUpdateEnum.Insert Then GetRecord(0, GetCurrentDate(), 0)
+            If rsMain Is Nothing OrElse UpdateMode = DataUpdateEnum.Insert Then GetRecord(0, Today, 0)
 
             If UpdateMode = DataUpdateEnum.Insert Then
                 dr = rsMain.NewRow

@@ -61,4 +61,13 @@ Public Class dLogInHistory
             Throw basGen.LANVOVEXError(ex, "UpdateLoginLog", gModuleName, True)
         End Try
     End Function
+    ' Plain form, as the other data classes save a loaded table: the rows of rs are written back
+    ' to LoginLog.
+    Public Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
+        Try
+            Return UpdateDataTable(rs, True)
+        Catch ex As Exception
+            Throw basGen.LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
+        End Try
+    End Function
 End Class
