@@ -99,7 +99,7 @@ Partial Public Class bNpaCal
                 ' same date does not add a second row.
                 If objNAc.InsertUpdateRecord(IIf(AutoNo = 0, DataUpdateEnum.Insert, DataUpdateEnum.Update)) = False Then Exit Function
                 'Mark Ip Outstanding
-                PendingAmt = objAcInt.getIntPending(rsMain.Rows(0)("Acno"), dInterestMaster.IntPendingType.Principal)
+                PendingAmt = objAcInt.getIntPending(rsMain.Rows(0)("Acno"), dInterestMaster.IntPendingType.IntAll)
                 If PendingAmt > 0 Then
                     ' The previous nature 1 provision is set to status 2, and its net amount
                     ' becomes ProvRev. Only the difference goes into the running credit. For
@@ -171,7 +171,7 @@ Partial Public Class bNpaCal
                 objNpaPC.Status = 1
                 If objNpaPC.InsertUpdateRecord(IIf(AutoNo = 0, DataUpdateEnum.Insert, DataUpdateEnum.Update)) = False Then Exit Function
                 'Mark Ip Outstanding
-                PendingAmt = objAcInt.getIntPending(drMain("Acno"), dInterestMaster.IntPendingType.Interest)
+                PendingAmt = objAcInt.getIntPending(drMain("Acno"), dInterestMaster.IntPendingType.IntAll)
                 If PendingAmt > 0 Then
                     AutoNo = objNpaPC.getPrevProvisionAuto(drMain("Acno"), 3)
                     ProvRev = 0

@@ -248,7 +248,7 @@ Partial Public Class bNpaCal
                 For Each Dtr In rs.Rows
                     intPaid = Dtr("recamt")
                     im = New bInterestMaster
-                    intPending = im.getIntPending(Dtr("Acno"), CBSData.dInterestMaster.IntPendingType.General)
+                    intPending = im.getIntPending(Dtr("Acno"), CBSData.dInterestMaster.IntPendingType.IntAll)
                     im = Nothing
 
                     ' Accounts with no pending interest are skipped, so their received amount is
@@ -259,7 +259,7 @@ Partial Public Class bNpaCal
                 Next
             Else
                 im = New bInterestMaster
-                intPending = im.getIntPending(Acno, CBSData.dInterestMaster.IntPendingType.AccountWise)
+                intPending = im.getIntPending(Acno, CBSData.dInterestMaster.IntPendingType.IntAll)
                 im = Nothing
                 If intPending > 0 Then
                     If Not IntMasterReceive(Acno, WorkingDate, 0) Then Exit Function
@@ -400,7 +400,7 @@ Partial Public Class bNpaCal
                 For Each Dtr In rs.Rows
                     intPaid = Dtr("recamt")
                     im = New bInterestMaster
-                    intPending = im.getIntPending(Dtr("Acno"), CBSData.dInterestMaster.IntPendingType.General)
+                    intPending = im.getIntPending(Dtr("Acno"), CBSData.dInterestMaster.IntPendingType.IntAll)
                     im = Nothing
 
                     If intPending > 0 Then
@@ -411,7 +411,7 @@ Partial Public Class bNpaCal
                 Next
             Else
                 im = New bInterestMaster
-                intPending = im.getIntPending(Acno, CBSData.dInterestMaster.IntPendingType.AccountWise)
+                intPending = im.getIntPending(Acno, CBSData.dInterestMaster.IntPendingType.IntAll)
                 im = Nothing
                 If intPending > 0 Then
                     If Not IntMasterReve(Acno, WorkingDate, 0) Then Exit Function
