@@ -333,16 +333,16 @@ Partial Public Class bDailyTransactions
                 objmst = New bScheduleTypeMst
                 If Not objmst.GetRecordByAlphaCode(strSchNo) Then
                     Me.ErrorStr = Me.ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0189") & "|"
-                    Me.IsValidScheduleNumber = False : Exit Function
+                    IsValidScheduleNumber = False : Exit Function
                 ElseIf objmst.InstrumentType <> RemitTp Then
                     Me.ErrorStr = Me.ErrorStr & "Schedule type is not Set for HO Transactions|"
-                    Me.IsValidScheduleNumber = False : Exit Function
+                    IsValidScheduleNumber = False : Exit Function
                 ElseIf sCrDr = "CR" And (objmst.ORGCR = 0 And objmst.RESPCR = 0) Then
                     Me.ErrorStr = Me.ErrorStr & "HO Transaction Type Not Allow Credit|"
-                    Me.IsValidScheduleNumber = False : Exit Function
+                    IsValidScheduleNumber = False : Exit Function
                 ElseIf sCrDr = "DR" And (objmst.ORGDR = 0 And objmst.RESPDR = 0) Then
                     Me.ErrorStr = Me.ErrorStr & "HO Transaction Type Not Allow Debit|"
-                    Me.IsValidScheduleNumber = False : Exit Function
+                    IsValidScheduleNumber = False : Exit Function
                 End If
             Else
                 objRemitParam = New bRemitParameters
@@ -366,11 +366,11 @@ Partial Public Class bDailyTransactions
                     If blnMatchFound = True Then
                     Else
                         Me.ErrorStr = Me.ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0189") & "|"
-                        Me.IsValidScheduleNumber = False : Exit Function
+                        IsValidScheduleNumber = False : Exit Function
                     End If
                 Else 'Demand Draft Parameter is not set.
                     Me.ErrorStr = Me.ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0190") & "|"
-                    Me.IsValidScheduleNumber = False : Exit Function
+                    IsValidScheduleNumber = False : Exit Function
                 End If
             End If
 

@@ -72,10 +72,10 @@ Partial Public Class bDailyTransactions
                 End If
 
                 With MySplTrnObj
-                    ' The fields are joined by gFieldDelimeter in this order: original date,
+                    ' The fields are joined by vcTrnSplDelimiter in this order: original date,
                     ' record number, amount, received principal, charges, penal, interest. The
                     ' same layout is written again for the debit leg.
-                    .Particulars = vrOrgTrnDate & gFieldDelimeter & lgOrgRecNo & gFieldDelimeter & crTrnAmt & gFieldDelimeter & objTrnloandtl.RecPrinciple & gFieldDelimeter & objTrnloandtl.RecCharges & gFieldDelimeter & objTrnloandtl.RecPenal & gFieldDelimeter & objTrnloandtl.RecInterest
+                    .Particulars = vrOrgTrnDate & vcTrnSplDelimiter & lgOrgRecNo & vcTrnSplDelimiter & crTrnAmt & vcTrnSplDelimiter & objTrnloandtl.RecPrinciple & vcTrnSplDelimiter & objTrnloandtl.RecCharges & vcTrnSplDelimiter & objTrnloandtl.RecPenal & vcTrnSplDelimiter & objTrnloandtl.RecInterest
                     .ScrollID = ScrollID
                     .Status = 1
                 End With
@@ -162,7 +162,7 @@ Partial Public Class bDailyTransactions
                     With MySplTrnObj
                         .CorrAcNo = CType(dblNewAcno, Long)
                         .CorrAcName = gAccountName(dblNewAcno)
-                        .Particulars = vrOrgTrnDate & gFieldDelimeter & lgOrgRecNo & gFieldDelimeter & crTrnAmt & gFieldDelimeter & objTrnloandtl.RecPrinciple & gFieldDelimeter & objTrnloandtl.RecCharges & gFieldDelimeter & objTrnloandtl.RecPenal & gFieldDelimeter & objTrnloandtl.RecInterest
+                        .Particulars = vrOrgTrnDate & vcTrnSplDelimiter & lgOrgRecNo & vcTrnSplDelimiter & crTrnAmt & vcTrnSplDelimiter & objTrnloandtl.RecPrinciple & vcTrnSplDelimiter & objTrnloandtl.RecCharges & vcTrnSplDelimiter & objTrnloandtl.RecPenal & vcTrnSplDelimiter & objTrnloandtl.RecInterest
                         .ScrollID = ScrollID
                         .Status = 1
                     End With

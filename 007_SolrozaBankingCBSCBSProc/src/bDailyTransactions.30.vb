@@ -1,7 +1,6 @@
 Imports Solroza.Banking.CBS.Enums
 Imports Solroza.Banking.CBS.Enums.EnumClass
 Imports Solroza.Banking.CBS.CBSData
-Imports Solroza.Banking.CBS.Enums
 
 Partial Public Class bDailyTransactions
     Inherits BusinessCommon

@@ -1,7 +1,6 @@
 Option Strict Off
 Option Explicit On
 Imports Solroza.Banking.CBS.Enums
-Imports Solroza.Banking.CBS.Enums
 Imports System.Transactions
 Imports Solroza.Banking.CBS.CBSData
 Imports Solroza.Banking.CBS.Utility

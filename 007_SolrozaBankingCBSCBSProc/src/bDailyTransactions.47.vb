@@ -41,7 +41,7 @@ Partial Public Class bDailyTransactions
                 .PLAcNo = mChargesPlAcNo
                 .BranchCode = BranchCode
                 .CollectedAmount = 0
-                mReturn = .InsertUpdateRecord()
+                mReturn = .InsertUpdateRecord(DataUpdateEnum.Insert)
             End With
             Return mReturn
         Catch ex As Exception

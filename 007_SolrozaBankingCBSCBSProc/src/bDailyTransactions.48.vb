@@ -113,7 +113,7 @@ Partial Public Class bDailyTransactions
 
                 accountTypeRec = New bAccountTypeBr
 
-                RecordCount = accountTypeRec.GetRecord(AcTypeCode, get_gBranchCode(mvarAcNo), myAccount.CurrencyCode, True)
+                RecordCount = accountTypeRec.GetRecord(AcTypeCode, gBranchCode(mvarAcNo), myAccount.CurrencyCode, True)
                 dWithdwalpassingIndicator = accountTypeRec.WithdrawalPassing
 
                 accountTypeRec = Nothing
@@ -351,6 +351,29 @@ Partial Public Class bDailyTransactions
     End Function
 
     ''' <summary>
+    ''' The account's customer must have a record. A customer marked dead stays valid only while
+    ''' the account has a valid joint holder (blnJointNameExists).
+    ''' </summary>
+    ' Plain form written from its caller in IsValidAccount: the joint-holder rule is inferred.
+    Private Function IsValidCustomer(ByVal lgCustNo As Integer, ByVal blnJointNameExists As Boolean) As Boolean
+        Dim objCustomer As New bCustomer
+        Try
+            If Not objCustomer.GetRecord(lgCustNo) Then
+                ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0607") & "|"
+                Return False
+            End If
+            If objCustomer.Death = 1 And Not blnJointNameExists Then
+                ErrorStr = ErrorStr & "Customer is marked as dead|"
+                Return False
+            End If
+            Return True
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "IsValidCustomer", g_modName)
+        Finally
+            objCustomer = Nothing
+        End Try
+    End Function
+    ''' <summary>
     ''' A customer number with no record appends to ErrorStr and returns False.
     ''' </summary>
     Private Function IsValidCustomerForharges(lgCustNo As Integer) As Boolean
@@ -438,7 +461,7 @@ Partial Public Class bDailyTransactions
                         .AcNo = lgAgentAcno
                         .DepositNumber = 0 'Hardcoded because agent accounts can not have depositnumber
                         .Amount = curCommission
-                        .BranchCode = get_gBranchCode(lgAgentAcno)
+                        .BranchCode = gBranchCode(lgAgentAcno)
                         .Particulars = " Agent Commission from " & mAcno
                         .TrnDate = pTrnDate
                         ' Only credits (mCRDR 2) copy the scroll and batch numbers from this
@@ -490,7 +513,7 @@ Partial Public Class bDailyTransactions
             oDailyVch.AcNo = lgLoanAcno
             oDailyVch.DepositNumber = 0 'Hardcoded because only one installment is allowed to be paid agains the RD Accountin a day
             oDailyVch.Amount = curLoanAmt
-            oDailyVch.BranchCode = get_gBranchCode(lgLoanAcno)
+            oDailyVch.BranchCode = gBranchCode(lgLoanAcno)
             oDailyVch.Particulars = "Installment Received From A/c " & mAcno
             oDailyVch.TrnDate = pTrnDate
             If mCRDR = 2 Then
@@ -614,7 +637,7 @@ Partial Public Class bDailyTransactions
 
         Try
             bActypeInfo = New bDailyDepositControl
-            bActypeInfo.GetRecordByAccountType(pActype)
+            bActypeInfo.GetRecordByAccountType(pActype, GetRecordConditionEnum.GetSchemeRecord)
             Return bActypeInfo.PremPtyRecPLAc
 
         Catch ex As Exception

@@ -148,7 +148,7 @@ Partial Public Class bDailyTransactions
 				AccountClassInstance = New bAccountTypeBr
 				
 				With AccountClassInstance
-					IsRecordExists = .GetRecord(mvarAcNo, AccountClassInstance.GetBranchCode(CStr(mvarAcNo)), myAccount.CurrencyCode, True)
+					IsRecordExists = .GetRecord(mvarAcNo, gBranchCode(mvarAcNo), myAccount.CurrencyCode, True)
 					' With no branch scheme record, no amount rules apply and the withdrawal
 					' passes.
 					If IsRecordExists Then
