@@ -11,6 +11,60 @@ Partial Public Class bDailyTransactions
 	Implements System.IDisposable
 
     ''' <summary>
+    ''' Passes (authorises) the voucher identified by BranchID, the current working date and
+    ''' RecordNo, as the Supervisor from the AuthorisationNode set before the call. Unless
+    ''' blnForcePass is set, IsPassing must allow the supervisor to pass it; its reason comes back
+    ''' in pReason. Returns True once the authorised record and its balances are saved; otherwise
+    ''' False with the reasons in ErrorStr, separated by "|".
+    ''' </summary>
+    ' Plain form written from its callers, following RejectTrn: load, check, IsPassing, save as authorised.
+    Public Function PassTrn(ByVal BranchID As Integer, ByVal RecordNo As Integer, Optional ByVal AuthoId As AuthoIDEnum = 0, Optional ByRef pReason As Short = 0, Optional ByVal blnForcePass As Boolean = False) As Boolean
+        Dim lngWorkingDate As Object
+        Dim lAuthorisationNode As Short
+        Dim lSupervisor As Integer
+        Try
+            ErrorStr = ""
+            lngWorkingDate = FetchWorkingDate(BranchID)
+            If IsDBNull(lngWorkingDate) Then
+                ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0235") & "|" 'No Process Date
+                Return False
+            End If
+            ' The authoriser is captured before GetRecord loads the voucher's own values.
+            lAuthorisationNode = AuthorisationNode
+            lSupervisor = Supervisor
+            If Not GetRecord(BranchID, lngWorkingDate, RecordNo, Nothing, Nothing) Then
+                ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0179") & "|"
+                Return False
+            End If
+            If (mvarStatus = 1) Then
+                ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0237") & "|" 'Already Rejected
+                Return False
+            End If
+            If (mvarAuthorised = 1) Then
+                ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0238") & "|" 'Already Authorised
+                Return False
+            End If
+            If Not blnForcePass Then
+                If Not IsPassing(pReason, lSupervisor) Then
+                    ErrorStr = ErrorStr & PassingMessages
+                    Return False
+                End If
+            End If
+            mvarSupervisor = lSupervisor
+            mvarAuthorisationNode = lAuthorisationNode
+            mvarAuthorisationTime = Now
+            mvarAuthorised = 1
+            TrnProcessType = TransProcessEnum.UpdateAutho
+            If Not InsertUpdateRecord(DataUpdateEnum.Update) Then
+                ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0218") & "|"
+                Return False
+            End If
+            Return True
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "PassTrn", g_modName)
+        End Try
+    End Function
+    ''' <summary>
     ''' Rejects the voucher identified by BranchID, the current working date and RecordNo. Returns
     ''' True only once the rejected record has been saved; every early exit returns False and leaves
     ''' the reasons in ErrorStr, separated by "|".

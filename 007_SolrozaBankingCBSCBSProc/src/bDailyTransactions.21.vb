@@ -132,6 +132,40 @@ Partial Public Class bDailyTransactions
             Throw LANVOVEXError(ex, "IsTokenInTrn", g_modName)
         End Try
     End Function
+    ''' <summary>
+    ''' Sets the instrument status of a daily remittance record (DD, BC or PO) to pStatus after a
+    ''' cancellation, revalidation, copy issue or pay-order change. The record is found by pAuto
+    ''' when it is above 0, else by branch, alpha, number, date and remittance type. A duplicate
+    ''' instrument number above 0 is stored with its alpha. False when no record is found.
+    ''' </summary>
+    ' Plain form written from its callers in bRemitTransaction and bDraftLost.
+    Public Function fMarkDDCanceledRevalue(ByVal pBranchId As Integer, ByVal pInstrAlpha As String, ByVal pInstrNo As Integer, ByVal pInstrDate As Object, ByVal pStatus As BCPOStatusEnum, ByVal pDupInstrNo As Integer, ByVal pDupInstrAlpha As String, ByVal pRemitType As RemittanceParam, ByVal pAuto As Integer) As Boolean
+        Dim objRemit As New bTrnRemitDetails
+        Dim blnFound As Boolean
+        Try
+            If pAuto > 0 Then
+                blnFound = objRemit.GetRecord(pBranchId, pInstrDate, pAuto)
+            Else
+                blnFound = objRemit.fGetRecordOnDDPONo(pBranchId, pInstrAlpha, pInstrNo, pInstrDate, pRemitType)
+            End If
+            If Not blnFound Then
+                ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0182") & "|"
+                Return False
+            End If
+            With objRemit
+                .InstrumentStatus = pStatus
+                If pDupInstrNo > 0 Then
+                    .DupInstrumentNumber = pDupInstrNo
+                    .DupInstrumentAlpha = pDupInstrAlpha
+                End If
+                Return .InsertUpdateRecord(DataUpdateEnum.Update)
+            End With
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "fMarkDDCanceledRevalue", g_modName)
+        Finally
+            objRemit = Nothing
+        End Try
+    End Function
     Public Function PassTransferBatch(ByVal OptionForAutho As TransactionPassRejectEnum,
                                                ByVal lgScrollId As Integer, ByVal lgBranchId As Integer,
                                                Optional ByRef RejectId As Object = Nothing) As Boolean
