@@ -71,6 +71,32 @@ Partial Public Class bPassingLevel
     ''' </summary>
     Const g_modName As String = "Solroza.Banking.CBS." & "CBSProc" & ".bPassingLevel"
 
+    ''' <summary>
+    ''' The passing limit of this level for a transaction nature: the cash, clearing or transfer
+    ''' limit on the credit or debit side, or its inter-branch (IB) counterpart when
+    ''' IsInterBranch is set. A nature outside these gives 0.
+    ''' </summary>
+    ' Plain form written from its callers (IsPassing, RejectTrn, cashier Reject).
+    Public ReadOnly Property Item(ByVal CrDr As TransactionNatureEnum, Optional ByVal IsInterBranch As Boolean = False) As Decimal
+        Get
+            Select Case CrDr
+                Case TransactionNatureEnum.Withdrawal, TransactionNatureEnum.Debit, TransactionNatureEnum.DebitCash, TransactionNatureEnum.TrnNatureCashDebit
+                    Return IIf(IsInterBranch, mvarIBDebitCash, mvarDebitCash)
+                Case TransactionNatureEnum.ChequeWithdrawal, TransactionNatureEnum.DebitClearing, TransactionNatureEnum.ClearingDebit, TransactionNatureEnum.TrnNatureClearingDebit
+                    Return IIf(IsInterBranch, mvarIBDebitClearing, mvarDebitClearing)
+                Case TransactionNatureEnum.TransferDebit, TransactionNatureEnum.DebitTransfer
+                    Return IIf(IsInterBranch, mvarIBDebitTransfer, mvarDebitTransfer)
+                Case TransactionNatureEnum.Deposit, TransactionNatureEnum.Credit, TransactionNatureEnum.CreditCash, TransactionNatureEnum.TrnNatureCashCredit
+                    Return IIf(IsInterBranch, mvarIBCreditCash, mvarCreditCash)
+                Case TransactionNatureEnum.ChequeDeposit, TransactionNatureEnum.CreditClearing, TransactionNatureEnum.ClearingCredit, TransactionNatureEnum.TrnNatureClearingCredit
+                    Return IIf(IsInterBranch, mvarIBCreditClearing, mvarCreditClearing)
+                Case TransactionNatureEnum.TransferCredit, TransactionNatureEnum.CreditTransfer, TransactionNatureEnum.TrnNatureTransferCredit
+                    Return IIf(IsInterBranch, mvarIBCreditTransfer, mvarCreditTransfer)
+                Case Else
+                    Return 0
+            End Select
+        End Get
+    End Property
     Public Property Code() As Short
         Get
             Code = mvarCode
