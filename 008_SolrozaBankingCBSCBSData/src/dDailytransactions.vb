@@ -697,6 +697,63 @@ Partial Public Class dDailytransactions
         End Try
     End Function
 
+    ''' <summary>
+    ''' Total of today's live remittance vouchers of the given remitting branch for DD: issues
+    ''' (pDDIssuePayTp 1, credit natures) or payments (2, debit natures). Same-branch drafts, so the
+    ''' amount is already in base currency. 0 when there are none.
+    ''' </summary>
+    ' Plain form written from its callers (branch-wise DD limit check).
+    Public Function GetTotalDDIssueOrPaymentAmt(ByVal pDDIssuePayTp As Short, ByVal lgBranchId As Integer) As Decimal
+        Try
+            Return SumRemitAmount("DD", pDDIssuePayTp, lgBranchId)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "GetTotalDDIssueOrPaymentAmt", g_modName, True)
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' As GetTotalDDIssueOrPaymentAmt for mail (pMTTTInd 1, "MT") or telegraphic (2, "TT")
+    ''' transfers; pIssPayInd 1 totals issues and 2 payments.
+    ''' </summary>
+    ' Plain form written from its callers (branch-wise MT/TT limit check).
+    Public Function GetTotalMTTTIssueOrPaymentAmt(ByVal pMTTTInd As Short, ByVal pIssPayInd As Short, ByVal pBranchId As Integer) As Decimal
+        Try
+            Return SumRemitAmount(IIf(pMTTTInd = 1, "MT", "TT"), pIssPayInd, pBranchId)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "GetTotalMTTTIssueOrPaymentAmt", g_modName, True)
+        End Try
+    End Function
+
+    Private Function SumRemitAmount(ByVal pSubTrCode As String, ByVal pIssPayInd As Short, ByVal pRemBranch As Integer) As Decimal
+        Dim dt As DataTable
+        dt = OpenParamTable("select sum(d.amount) from dailytransactions d, trnremitdetails r where r.auto=d.auto and r.branchcode=d.branchcode and r.trndate=d.trndate" &
+                            " and r.rembranchcode=@p0 and upper(r.subtrcode)=@p1 and d.crdr" & IIf(pIssPayInd = 1, "<=3", ">3") & " and " &
+                            GetIsNullForSQL() & "(d.status,0)=0", pRemBranch, pSubTrCode)
+        If dt.Rows.Count = 0 OrElse IsDBNull(dt.Rows(0)(0)) Then Return 0
+        Return CDec(dt.Rows(0)(0))
+    End Function
+
+    ''' <summary>
+    ''' Live vouchers of the branch still waiting for their denominations (DenominationFlag not
+    ''' set), optionally narrowed to a currency, one voucher (pAutoNo), unauthorised vouchers only
+    ''' (blnUnAutho) and one operator (intOpr).
+    ''' </summary>
+    ' Plain form written from its caller (bDailyTransactions.GetListForDenominationEntry).
+    Public Function GetListForDenominationEntry(ByVal lgBranchId As Integer, ByVal pCurrencyCode As String, ByVal pAutoNo As Integer, ByVal blnUnAutho As Boolean, ByVal intOpr As Integer) As DataTable
+        Dim sSql As String
+        Try
+            sSql = "select * from dailytransactions where branchcode=@p0 and " & GetIsNullForSQL() & "(status,0)=0 and " &
+                   GetIsNullForSQL() & "(denominationflag,0)=0"
+            If pCurrencyCode <> "" Then sSql = sSql & " and currencycode=@p1"
+            If pAutoNo > 0 Then sSql = sSql & " and auto=@p2"
+            If blnUnAutho Then sSql = sSql & " and " & GetIsNullForSQL() & "(authorised,0)=0"
+            If intOpr > 0 Then sSql = sSql & " and operator=@p3"
+            Return OpenParamTable(sSql & " order by auto", lgBranchId, pCurrencyCode, pAutoNo, intOpr)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "GetListForDenominationEntry", g_modName, True)
+        End Try
+    End Function
+
 #End Region
 
 End Class
