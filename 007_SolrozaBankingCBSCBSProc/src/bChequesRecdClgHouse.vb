@@ -491,7 +491,7 @@ Public Class bChequesRecdClgHouse
                     .BranchCode = mvarEntryBranchCode
                     .AcNo = BankingGLAccount
                     .TrnDate = lgEntryDate
-                    .AcType = CTL_GetModuleForAc(BankingGLAccount, mvarEntryBranchCode)
+                    .AcType = gAccountType(BankingGLAccount)
                     .TrnType = 3
                     .CrDr = 3
                     .Amount = mvarAmount
@@ -538,7 +538,7 @@ Public Class bChequesRecdClgHouse
                         .BranchCode = mvarEntryBranchCode
                         .AcNo = HOAccNo
                         .TrnDate = lgEntryDate
-                        .AcType = CTL_GetModuleForAc(HOAccNo, mvarEntryBranchCode)
+                        .AcType = gAccountType(HOAccNo)
                         .TrnType = 3
                         .CrDr = 6
                         .Amount = vchAmount

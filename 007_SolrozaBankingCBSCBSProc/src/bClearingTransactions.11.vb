@@ -288,7 +288,7 @@ Partial Public Class bClearingTransactions
                                        BranchID, vrClgDate)
                    Else
                        dtClg = GetListForPosting_Cr(ClearingPostCreditEnum.CreditAutoPosting_OtherThanPendingForfiltration, _
-                                       BranchID, vrClgDate, vrlgRecNo:=vrlgRecNo) 'Do Not Remove This Flag
+                                       BranchID, vrClgDate, lgAutoNo:=vrlgRecNo) 'Do Not Remove This Flag
                    End If
                ElseIf Not VB.IsNothing(iClgType) Then
                    If VB.IsNothing(vrlgRecNo) Then
@@ -465,7 +465,7 @@ Partial Public Class bClearingTransactions
 
                                ' Reached only when the posting above did not jump to ErrExit.
                                Status = 2
-                               InsertUpdate = InsertUpdateRecord()
+                               InsertUpdate = InsertUpdateRecord(DataUpdateEnum.Update)
                                If InsertUpdate Then
                                    ' The slip is linked to the daily transaction only after the
                                    ' clearing record itself was saved.

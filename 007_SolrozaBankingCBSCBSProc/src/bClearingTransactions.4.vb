@@ -66,11 +66,11 @@ Partial Public Class bClearingTransactions
             If mvarBaseType = 2 Or mvarBaseType = 3 Then
 
                 If isNewAcPeriod() Then
-                    If Not isTrnValidDuringNewAcPeriod(Me.gStatusCode(Acno), Me.Amount, mvarCurrencyCode) Then tmpOK = False
+                    If Not isTrnValidDuringNewAcPeriod(Me.gAccountType(Acno), Me.Amount, mvarCurrencyCode) Then tmpOK = False
                 End If
 
                 If Me.IsFirstTrnEntryofTheAc(Me.Acno) Then
-                    If Not isTrnValidForFirstEntry(Me.gStatusCode(Acno), Me.Amount, Me.CurrencyCode) Then tmpOK = False
+                    If Not isTrnValidForFirstEntry(Me.gAccountType(Acno), Me.Amount, Me.CurrencyCode) Then tmpOK = False
                 End If
 
             End If

@@ -278,7 +278,7 @@ Public Class bDailyAgent
                     OrigLoginPSWEncrypted = ""
                 Else
                     OrigLoginPSWEncrypted = CStr(rsMain.Rows(0).Item("loginpsw"))
-                    mvarLoginPSW = CStr(IIf(IsDBNull(rsMain.Rows(0).Item("loginpsw")), "", New General.oldFunctions().Decrypt3Des(CStr(rsMain.Rows(0).Item("loginpsw")), General.oldFunctions.eSoftware.Banking)))
+                    mvarLoginPSW = CStr(IIf(IsDBNull(rsMain.Rows(0).Item("loginpsw")), "", New Solroza.General.clsFunctions().Decrypt3Des(CStr(rsMain.Rows(0).Item("loginpsw")), Solroza.General.clsFunctions.eSoftware.Banking)))
                 End If
                 CommPatternForLien = CStr(IIf(IsDBNull(.Rows(0).Item("CommPatternForLien")), "", .Rows(0).Item("CommPatternForLien")))
                 CommSubPatternNoForLien = CStr(IIf(IsDBNull(.Rows(0).Item("CommSubPatternNoForLien")), "", .Rows(0).Item("CommSubPatternNoForLien")))
@@ -288,7 +288,7 @@ Public Class bDailyAgent
         End Try
     End Sub
     Private Sub FillRs()
-        Dim lclsFunc As General.oldFunctions
+        Dim lclsFunc As Solroza.General.clsFunctions
         Try
             With rsMain
                 .Rows(0).Item("BranchCode") = IIf(BranchCode = 0, DBNull.Value, BranchCode)
@@ -313,8 +313,8 @@ Public Class bDailyAgent
                 If "" & mvarLoginPSW = "" Then
                     .Rows(0).Item("loginpsw") = IIf(OrigLoginPSWEncrypted = "", DBNull.Value, OrigLoginPSWEncrypted)
                 Else
-                    lclsFunc = New General.oldFunctions
-                    .Rows(0).Item("loginpsw") = CStr(lclsFunc.Encrypt3Des(LoginPSW, General.oldFunctions.eSoftware.Banking))
+                    lclsFunc = New Solroza.General.clsFunctions
+                    .Rows(0).Item("loginpsw") = CStr(lclsFunc.Encrypt3Des(LoginPSW, Solroza.General.clsFunctions.eSoftware.Banking))
                     lclsFunc = Nothing
                 End If
                 .Rows(0).Item("CommPatternForLien") = IIf(CommPatternForLien = "", DBNull.Value, CommPatternForLien)

@@ -241,7 +241,7 @@ Partial Public Class uCleringTransactions
             objDailyTrn = New dClearingTransactions
 
             'This indicates that by default  CreditAccount is debited
-            RevertInwardRtn_Deletion_Effects = objDailyTrn.RevertBalance_InwdRtn_Deletion(pAcno, sGetAccountStatus(pAcno), pChgAmt, "CR")
+            RevertInwardRtn_Deletion_Effects = objDailyTrn.RevertBalance_InwdRtn_Deletion(pAcno, gAccountType(pAcno), pChgAmt, "CR")
 
             'Now Lets Get the Clearing Gl account of that city where the Branch lies
             CityID = getBranchCityId(pBranchId)
@@ -253,7 +253,7 @@ Partial Public Class uCleringTransactions
                     glAcno = objCity.ClearingGLAc
                     If glAcno > 0 Then
                         'Debit the Gl Here
-                        RevertInwardRtn_Deletion_Effects = objDailyTrn.RevertBalance_InwdRtn_Deletion(glAcno, sGetAccountStatus(glAcno), pTrnAmount, "CR")
+                        RevertInwardRtn_Deletion_Effects = objDailyTrn.RevertBalance_InwdRtn_Deletion(glAcno, gAccountType(glAcno), pTrnAmount, "CR")
                     End If
                 End If
             End If
@@ -266,7 +266,7 @@ Partial Public Class uCleringTransactions
             objChgCalc.GetRunTimeChgForPatternSubPattern(pAcno, AccountModuleCodeEnum.Clearing, pPatternNo, pSubPattern, lngChgGlAc, 0, 0, 0, False, False, 0, 0, "", "", 0, False, 0, 0)
             If (lngChgGlAc > 0) Then
                 'Credit The Gl Here
-                RevertInwardRtn_Deletion_Effects = objDailyTrn.RevertBalance_InwdRtn_Deletion(lngChgGlAc, sGetAccountStatus(lngChgGlAc), pChgAmt, "DR")
+                RevertInwardRtn_Deletion_Effects = objDailyTrn.RevertBalance_InwdRtn_Deletion(lngChgGlAc, gAccountType(lngChgGlAc), pChgAmt, "DR")
             End If
 
             'Delete This transaction from DailyTransaction Table InwardRetrun VoucherTOken Value Is > 77 

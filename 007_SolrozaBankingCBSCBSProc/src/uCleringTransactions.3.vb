@@ -224,7 +224,7 @@ Partial Public Class uCleringTransactions
                     ScrollID = objNum.NextNumber(RunningNumbersEnum.CLG_Scroll_ID)
                 End If
 
-                AcType = getMyAcType(AcNo)
+                AcType = gAccountType(AcNo)
 
                 TrnDate = WorkingDate
 

@@ -183,8 +183,8 @@ Partial Public Class uCleringTransactions
             If Success Then
                 ' Deno is indexed by CrDr, so credit and debit vouchers can have different
                 ' ceilings.
-                If Me.Amount > oPLevel.Deno(CShort(Me.CrDr)) Then
-                    ErrorStr = ErrorStr & String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0265"), oPLevel.Deno(CShort(Me.CrDr))) & "|"
+                If Me.Amount > oPLevel.PassingLimit(CShort(Me.CrDr)) Then
+                    ErrorStr = ErrorStr & String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0265"), oPLevel.PassingLimit(CShort(Me.CrDr))) & "|"
                     PassTrn = False
                     GoTo ErrorLine
                 End If
@@ -193,7 +193,7 @@ Partial Public Class uCleringTransactions
             ' The second ceiling comes from the authoriser's own passing level, for the same
             ' grade, currency and CrDr.
             Success = oPLevel.GetRecord(lngUsersPLevel, lngBranchGrade, mvarCurrencyCode)
-            If Me.Amount > CDec(oPLevel.Deno(CShort(Me.CrDr))) Then
+            If Me.Amount > CDec(oPLevel.PassingLimit(CShort(Me.CrDr))) Then
                 ErrorStr = ErrorStr & String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0266"), "|") & "|"
                 PassTrn = False
                 GoTo ErrorLine
@@ -346,7 +346,7 @@ ErrorLine:
     ''' </summary>
     Public Function Generate_GL_Voucher(ByVal vTotClgChg As Object, ByVal vTotClgAmt As Object, Optional ByRef lngAuto As Long = 0, Optional ByRef dblClgGlAcno As Double = 0, Optional ByRef bytBaseType As Byte = 0) As Boolean
         Dim iCount As Short
-        Dim rsBP As Solroza.Banking.CBS.bBankParameters = New Solroza.Banking.CBS.bBankParameters
+        Dim rsBP As Solroza.Banking.CBS.CBSProc.bBankParameters = New Solroza.Banking.CBS.CBSProc.bBankParameters
 
         Dim cities As bCities = New bCities
         Dim rsBm As bBranchMaster = New bBranchMaster
@@ -362,7 +362,7 @@ ErrorLine:
             If objDlyPost Is Nothing Then objDlyPost = New uDailyTransactions
 
 
-            rsBP = New Solroza.Banking.CBS.bBankParameters
+            rsBP = New Solroza.Banking.CBS.CBSProc.bBankParameters
             cities = New bCities
             rsBm = New bBranchMaster
             If rsBm.GetRecord(Me.BranchCode) Then

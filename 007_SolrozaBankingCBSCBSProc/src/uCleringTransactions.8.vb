@@ -274,7 +274,7 @@ Partial Public Class uCleringTransactions
                                 GoTo LABBEL
                             End If
 
-                            nBaseType = get_gBaseType(AcNo)
+                            nBaseType = gBaseType(AcNo)
                             Dim bBalAvlFlag As Boolean = True
                             dtGl = FetchWorkingDate((BranchCode))
                             ' Only accounts with base type 2 or 3 are checked for balance. All

@@ -177,7 +177,7 @@ ExitFXN:
             End If
 
 
-            mvarAcType = Acc(mvarAcNo)
+            mvarAcType = gAccountType(mvarAcNo)
 
             FillRs(mIndex)
             UpdateDailyTransaction = objTrans.InsertUpdateRecord(rsMain)

@@ -85,10 +85,10 @@ Partial Public Class uDailyTransactions
             rsFunc = PassingLevel.GetRecord(1, BranchGrade, mvarCurrencyCode)
 
             If rsFunc = True Then
-                If mvarAmount > PassingLevel.Item(mvarCrDr) Then
+                If mvarAmount > PassingLevel.PassingLimit(mvarCrDr) Then
                     pReason = 1
                     flg = False
-                    PassingMessages &= String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0303"), PassingLevel.Item(mvarCrDr)) & "|"
+                    PassingMessages &= String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0303"), PassingLevel.PassingLimit(mvarCrDr)) & "|"
                     flg = False
                     GoTo IsPassing
                 End If
@@ -98,7 +98,7 @@ Partial Public Class uDailyTransactions
             rsFunc = PassingLevel.GetRecord(UserPassLevel, BranchGrade, mvarCurrencyCode)
 
             Dim BankPassAmtBasedOnTrnNature As Decimal
-            BankPassAmtBasedOnTrnNature = PassingLevel.Item(mvarCrDr)
+            BankPassAmtBasedOnTrnNature = PassingLevel.PassingLimit(mvarCrDr)
             ' For this program id, when the bank short name is PB, the passer's own limit is
             ' skipped, but the level 1 cap above still applied. Appending "" turns a missing
             ' setting into an empty string.

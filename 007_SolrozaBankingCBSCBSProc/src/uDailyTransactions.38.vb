@@ -985,7 +985,7 @@ RoundInterestDebitToAccount:
 
                                 ' If the account type is not found, the entries at 832-901 are
                                 ' skipped, but the credit and payout at 904-937 still run.
-                                If .GetRecord(Me.Item(mvarMovAcNo), Accounts.CurrencyCode) Then
+                                If .GetRecord(Me.gAccountType(mvarMovAcNo), Accounts.CurrencyCode) Then
                                     ' IIf evaluates both branches; DBNull becomes account 0.
                                     mvarAcNo = IIf(IsDBNull(.InterestPaidAccount), 0, .InterestPaidAccount)
                                     mvarParticulars = "Excess Interest Payment  " & mvarMovAcNo & "\" & mvarMovDepNo
@@ -1163,7 +1163,7 @@ RoundInterestDebitToAccount:
                             If mvarInterestCreditToPayable <> 0 Or mvarExcessInterestCreditToPayable <> 0 Then
                                 If mvarIntPayToAc <> 0 Then
                                     If oAcc.IsAccountExists(mvarIntPayToAc) Then
-                                        mvarAcNo = mvarOT : mvarDepositNumber = 0 : mvarAcType = Item(mvarAcNo) : mvarCrDr = TransactionNatureEnum.CrTfr : mvarTrnType = TransactionCodeEnum.Transfer
+                                        mvarAcNo = mvarOT : mvarDepositNumber = 0 : mvarAcType = gAccountType(mvarAcNo) : mvarCrDr = TransactionNatureEnum.CrTfr : mvarTrnType = TransactionCodeEnum.Transfer
                                         If mvarInterestCreditToPayable Then
                                             mvarAmount = mvarInterestCreditToPayable : mvarAuto = 0
                                             bSaved = InsertUpdateRecord(DataUpdateEnum.Insert)
@@ -1178,7 +1178,7 @@ RoundInterestDebitToAccount:
                             If mvarInterestDebitToPayable <> 0 Or mvarExcessInterestDebitToPayable <> 0 Then
                                 If mvarIntPayToAc <> 0 And mvarVchType <> VoucherTypesEnum.vchPayOrderClaimPayment Then
                                     If oAcc.IsAccountExists(mvarOT) Then
-                                        mvarAcNo = mvarOT : mvarDepositNumber = 0 : mvarAcType = Item(mvarAcNo) : mvarTokenID = mvarSaveTokenID
+                                        mvarAcNo = mvarOT : mvarDepositNumber = 0 : mvarAcType = gAccountType(mvarAcNo) : mvarTokenID = mvarSaveTokenID
                                         ' Precedence gives ((debit within the remaining deposit)
                                         ' And mvarPartWithDP <> 1) Or mvarPartWithDP = 2. The
                                         ' payable debit is netted against the interest credited to
@@ -1250,21 +1250,21 @@ ExcessInterestDebit:
                                     If oAcc.IsAccountExists(mvarIntPayToAc) Then
                                         'daily trn interest accure provision
                                         mvarAcNo = mvarIntPayToAc
-                                        mvarDepositNumber = 0 : mvarAcType = Item(mvarAcNo)
+                                        mvarDepositNumber = 0 : mvarAcType = gAccountType(mvarAcNo)
                                         mvarTrnType = TransactionCodeEnum.Transfer
                                         If mvarInterestProvisionCreditToPayable <> 0 Then
                                             mvarCrDr = TransactionNatureEnum.CrTfr : mvarAmount = mvarInterestProvisionCreditToPayable : mvarAuto = 0 : mvarVoucherType = VoucherTypesEnum.vchPaySlip : bSaved = InsertUpdateRecord(DataUpdateEnum.Insert)
 
                                             'Deposit Account interest accure provision
                                             mvarAcNo = mvarMovAcNo
-                                            mvarDepositNumber = mvarMovDepNo : mvarAcType = Item(mvarMovAcNo)
+                                            mvarDepositNumber = mvarMovDepNo : mvarAcType = gAccountType(mvarMovAcNo)
                                             mvarTrnType = TransactionCodeEnum.olddeposit
                                             mvarVoucherType = VoucherTypesEnum.vchPaySlip : bSaved = InsertUpdateRecord(DataUpdateEnum.Insert)
                                         End If
                                     End If
                                 Else
                                     If oAcc.IsAccountExists(mvarOT) Then
-                                        mvarAcNo = mvarOT : mvarDepositNumber = 0 : mvarAcType = Item(mvarOT)
+                                        mvarAcNo = mvarOT : mvarDepositNumber = 0 : mvarAcType = gAccountType(mvarOT)
                                         mvarTrnType = TransactionCodeEnum.Transfer
                                         If mvarInterestProvisionCreditToPayable <> 0 Then mvarCrDr = TransactionNatureEnum.CrTfr : mvarAmount = mvarInterestProvisionCreditToPayable : mvarAuto = 0 : mvarVoucherType = VoucherTypesEnum.vchPaySlip : bSaved = InsertUpdateRecord(DataUpdateEnum.Insert)
                                         If mvarInterestProvisionDebitToPayable <> 0 Then mvarCrDr = TransactionNatureEnum.DrTfr : mvarAmount = mvarInterestProvisionDebitToPayable : mvarAuto = 0 : mvarVoucherType = VoucherTypesEnum.vchPaySlip : bSaved = InsertUpdateRecord(DataUpdateEnum.Insert)
@@ -1277,7 +1277,7 @@ ExcessInterestDebit:
                         ' balances the two debits at 655-687.
                         If mvarTaxAmount <> 0 Then
                             If mvarTDSPayToAc <> 0 AndAlso oAcc.IsAccountExists(mvarTDSPayToAc) Then
-                                mvarAcNo = mvarTDSPayToAc : mvarDepositNumber = 0 : mvarAcType = Item(mvarAcNo) : mvarCrDr = TransactionNatureEnum.CrTfr : mvarTrnType = TransactionCodeEnum.Transfer : mvarAmount = mvarTaxAmount : mvarAuto = 0 : mvarVoucherType = VoucherTypesEnum.vchPaySlip : bSaved = InsertUpdateRecord(DataUpdateEnum.Insert)
+                                mvarAcNo = mvarTDSPayToAc : mvarDepositNumber = 0 : mvarAcType = gAccountType(mvarAcNo) : mvarCrDr = TransactionNatureEnum.CrTfr : mvarTrnType = TransactionCodeEnum.Transfer : mvarAmount = mvarTaxAmount : mvarAuto = 0 : mvarVoucherType = VoucherTypesEnum.vchPaySlip : bSaved = InsertUpdateRecord(DataUpdateEnum.Insert)
                             End If
                         End If
 
@@ -1285,7 +1285,7 @@ ExcessInterestDebit:
                         ' Credits and debits are posted as separate entries.
                         If (mvarIntPaidToAc <> 0 And (mvarInterestCreditToPL <> 0 Or mvarInterestDebitToPL <> 0 Or mvarInterestProvisionCreditToPL <> 0 Or mvarInterestProvisionDebitToPL <> 0)) _
                                 AndAlso oAcc.IsAccountExists(mvarIntPaidToAc) Then
-                            mvarAcNo = mvarIntPaidToAc : mvarDepositNumber = 0 : mvarAcType = Item(mvarAcNo) : mvarTrnType = TransactionCodeEnum.PenPayable : mvarVoucherType = VoucherTypesEnum.vchPaySlip
+                            mvarAcNo = mvarIntPaidToAc : mvarDepositNumber = 0 : mvarAcType = gAccountType(mvarAcNo) : mvarTrnType = TransactionCodeEnum.PenPayable : mvarVoucherType = VoucherTypesEnum.vchPaySlip
                             If mvarInterestCreditToPL <> 0 Then mvarCrDr = TransactionNatureEnum.CrTfr : mvarAmount = mvarInterestCreditToPL : mvarAuto = 0 : bSaved = InsertUpdateRecord(DataUpdateEnum.Insert)
                             If mvarInterestDebitToPL <> 0 Then mvarCrDr = TransactionNatureEnum.DrTfr : mvarAmount = mvarInterestDebitToPL : mvarAuto = 0 : bSaved = InsertUpdateRecord(DataUpdateEnum.Insert)
                             If mvarInterestProvisionCreditToPL <> 0 Then mvarCrDr = TransactionNatureEnum.CrTfr : mvarAmount = mvarInterestProvisionCreditToPL : mvarAuto = 0 : bSaved = InsertUpdateRecord(DataUpdateEnum.Insert)

@@ -10,7 +10,7 @@ Partial Public Class uDailyTransactions
     ''' into an inter-branch contra and may also raise a BCTT tax voucher. Clearing, account,
     ''' risk, passbook, token, PPF and loan updates then follow. Returns the last step's result.
     ''' </summary>
-    Public Function InsertUpdateRecord(ByRef UpdateMode As DataUpdateEnum) As Boolean
+    Public Function InsertUpdateRecord(Optional ByRef UpdateMode As DataUpdateEnum = DataUpdateEnum.Insert) As Boolean
 
         Dim blnReturn As Boolean
         Dim blnInterBranchInd As Boolean

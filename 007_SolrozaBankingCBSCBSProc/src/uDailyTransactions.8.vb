@@ -382,7 +382,7 @@ Partial Public Class uDailyTransactions
                 objLooseChqBook = New bLooseChequeBook
                 With objLooseChqBook
                     If .GetRecordForMarking(BranchCode, ChequeNumber, ChequeAlpha) Then
-                        Select Case .Item(ChequeNumber)
+                        Select Case .CheqStatus(ChequeNumber)
                             Case ChequeBookStatusEnum.gChqIssued
                                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0123") & "|"
                                 IsValidChequeNumber = False

@@ -3,6 +3,7 @@ Option Explicit On
 Imports Solroza.Banking.CBS.Enums.EnumClass
 Public Class dTrnPassBook
     Inherits DataCommon
+    Implements IDisposable
 
     Protected Const gModuleName As String = "Solroza.Banking.CBS.CBSData.dTrnPassBook"
     Protected Const TableName As String = "TrnPassBook"
@@ -44,4 +45,10 @@ Public Class dTrnPassBook
         Return ExecuteQuery(strQuery, True, 180)
 
     End Function
+    ''' <summary>
+    ''' Callers hold this object in a Using block; leaving the block closes the connection.
+    ''' </summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        cnClose()
+    End Sub
 End Class
