@@ -464,4 +464,55 @@ RejectOver:
         End Try
     End Function
 
+    ''' <summary>
+    ''' Passes one cashier transaction, the counterpart of Reject: the cashier record is marked
+    ''' authorised (InsertUpdateRecord then updates the drawer) and its daily transaction is passed.
+    ''' </summary>
+    ' Plain form written from its caller (bReceiptPayment.PassRejectRecord); the code tells no use of pVerifyLiquidisation.
+    Public Function Pass(ByVal iBranchId As Integer, ByVal vTrnDate As Object, ByVal lngDlyAuto As Integer, ByVal iOperator As Integer, ByVal iSpr As Integer, ByVal iAuthoNode As Short, Optional ByVal pVerifyLiquidisation As Boolean = False, Optional ByVal pIsWithToken As Boolean = False) As Boolean
+        Pass = False
+        blnPass = False
+        blnReject = False
+        Try
+            If Me.DailyAuto <> lngDlyAuto Then
+                If Not GetRecordByDailyAuto(lngDlyAuto, vTrnDate, iBranchId) Then
+                    ErrorStr &= "Specified Record Not Found|"
+                    Exit Function
+                End If
+            End If
+            If iOperator = iSpr Then
+                ErrorStr &= "Entry operator and authoriser can not be same.|"
+                Exit Function
+            End If
+            If Me.Status = 9 Then
+                ErrorStr &= "Transaction Already Rejected|"
+                Exit Function
+            End If
+            If Me.Authorised = 1 Then
+                Return True
+            End If
+
+            Me.Authorised = 1
+            blnPass = True
+            If Me.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update, pIsWithToken) = False Then
+                ErrorStr &= GetBusinessMessage(BusinessResource.CommonResource, "Msg0163") & "|"
+                blnPass = False
+                Exit Function
+            End If
+
+            With MyDailyTrn
+                .Supervisor = iSpr
+                .AuthorisationNode = iAuthoNode
+                If Not .PassTrn(iBranchId, lngDlyAuto, EnumClass.AuthoIDEnum.Authorisation1, 0, False) Then
+                    ErrorStr &= .ErrorStr
+                    blnPass = False
+                    Exit Function
+                End If
+            End With
+            Pass = True
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "Pass", gModuleName)
+        End Try
+    End Function
+
 End Class

@@ -3,6 +3,26 @@ Imports Solroza.Banking.CBS.CBSData
 Imports Solroza.Banking.CBS.Enums
 Partial Public Class bCashierTransactions
     Inherits BusinessCommon
+    ' Cash options and account base types read by IsValidAccount. Option 1 is the cash deposit
+    ' and option 2 the withdrawal (see IsValidTeller). Base types 1-6 are those of Accounts:
+    ' 1 GL/PL, 2 savings, 3 current, 4 advances (the other operative accounts), 5 loan,
+    ' 6 deposit (recurring when SchemeNature is R). A deposit closed on maturity has status 9.
+    Private Const gConDeposit As Short = 1
+    Private Const gConWithdrawal As Short = 2
+    Private Const ConAccTypeGLPL As Short = 1
+    Private Const ConAccTypeSB As Short = 2
+    Private Const ConAccTypeCA As Short = 3
+    Private Const ConAccTypeOther As Short = 4
+    Private Const ConAccTypeLoan As Short = 5
+    Private Const ConAccTypeRD As Short = 6
+    Private Const ConStatusMaturedClosed As Short = 9
+    ' The code tells no value for these older base types; they only take an empty withdrawal
+    ' Case, so they are kept apart from 1-6 (guessed).
+    Private Const ConAccTypeGL As Short = 101
+    Private Const ConAccTypeOP As Short = 102
+    Private Const ConAccTypePL As Short = 103
+    Private Const ConAccTypeSS As Short = 104
+    Private Const ConAccTypeGSS As Short = 105
 
     'Output Parameters
 

@@ -629,7 +629,7 @@ Partial Public Class bDailyTransactions
                         If TrnProcessType = TransProcessEnum.tsAuthorisation Or TrnProcessType = TransProcessEnum.tsRestore Then
                             ' In a cross-currency case, a contra voucher with a cheque and a
                             ' nature above 3 is refused unless it goes through a bank draft.
-                            If mvarVoucherType = VoucherTypesEnum.ContraVoucher And mvarChequeNumber > 0 And CInt(mvarCrDr) > 3 And RemitDetails.TransactionThrough <> RemittanceTransTypeEnum.rmBankDraft Then
+                            If mvarVoucherType = VoucherTypesEnum.ContraVoucher And mvarChequeNumber > 0 And CInt(mvarCrDr) > 3 And RemitDetails.ModuleType <> ModuleTypesEnum.DemandDraft Then
                                 isValidAccount = False
                                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0065") & "|"
                                 Exit Function
@@ -656,7 +656,7 @@ Partial Public Class bDailyTransactions
 
                         'Warning Message Remittance Rate Used
                         If TrnProcessType = TransProcessEnum.tsAuthorisation Or TrnProcessType = TransProcessEnum.tsRestore Or TrnProcessType = TransProcessEnum.tsCashAuthorisation Then
-                            If (CrDr = TransactionNatureEnum.Debit Or CrDr = TransactionNatureEnum.dtContraDebit) And RemitDetails.TransactionThrough = RemittanceTransTypeEnum.rmBankDraft Then
+                            If (CrDr = TransactionNatureEnum.Debit Or CrDr = TransactionNatureEnum.dtContraDebit) And RemitDetails.ModuleType = ModuleTypesEnum.DemandDraft Then
                                 ' Bank draft debits show rates to seven decimals, for example
                                 ' 1.2345678, while other cases round to four, giving 1.2346.
                                 WarningMessages = WarningMessages & String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0067"), curConverAmt.ToString("0.0000"), _

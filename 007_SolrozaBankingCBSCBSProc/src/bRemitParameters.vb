@@ -662,6 +662,30 @@ Partial Public Class bRemitParameters : Inherits BusinessCommon
             Throw LANVOVEXError(ex, "IsValidAccount", gModuleName)
         End Try
     End Function
+    ''' <summary>
+    ''' Loads iAcno into objAccounts and checks that it is a GL/PL account (base type 1) of the
+    ''' kind asked for: AcType 1 is a general-ledger account, AcType 2 a profit-and-loss account.
+    ''' </summary>
+    Private Function CheckAccount(ByVal iAcno As Double, ByVal iGLPLType As GLPLTypeEnum) As Boolean
+        Try
+            CheckAccount = False
+            If Not objAccounts.GetRecord(iAcno) Then
+                ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0171") & vbNewLine 'Invalid Account Number
+                Exit Function
+            End If
+            If objAccounts.BaseType <> 1 Or objAccounts.AcType <> iGLPLType Then
+                If iGLPLType = GLPLTypeEnum.GeneralLedger Then
+                    ErrorStr = ErrorStr & "Account " & iAcno & " is not a General Ledger Account" & vbNewLine
+                Else
+                    ErrorStr = ErrorStr & "Account " & iAcno & " is not a Profit and Loss Account" & vbNewLine
+                End If
+                Exit Function
+            End If
+            CheckAccount = True
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "CheckAccount", gModuleName)
+        End Try
+    End Function
     Public Function SaveAll()
 
     End Function

@@ -663,8 +663,8 @@ Public Class bSafeCustody
         Try
             lDtmTrnDt = FetchWorkingDate(lgBranchId)
             strSubPattern = pstrChgSubPattern
-            lngChgID = Common.enuCharges.SafeCustody
-            leFunctionType = lobjCharge.GetFunctionType(dblAcNo, Common.enuCharges.SafeCustody, lgBranchId, pstrChgPattern, pstrChgSubPattern, dblVATPer)
+            lngChgID = EnumCharges.ChargesEnum.chgSafeCustody
+            leFunctionType = lobjCharge.GetFunctionType(dblAcNo, EnumCharges.ChargesEnum.chgSafeCustody, lgBranchId, pstrChgPattern, pstrChgSubPattern, dblVATPer)
             ' The charge setup for the account, pattern and sub-pattern picks the calculator. The
             ' three system-charge types and any unlisted type leave the charge at 0. ErrFun also
             ' appends the calculator's ErrorStr.
@@ -700,7 +700,7 @@ Public Class bSafeCustody
         Dim lPlAc As Double
         Dim ldtmWorkingDate As Object
         Try
-            lPlAc = objbChgGradeBrh.GetPlAcForAcNoandChargeNo(AcNo, Common.enuCharges.SafeCustody)
+            lPlAc = objbChgGradeBrh.GetPlAcForAcNoandChargeNo(AcNo, EnumCharges.ChargesEnum.chgSafeCustody)
             lblnPosted = True
             ldtmWorkingDate = FetchWorkingDate(BranchCode)
             ' lblnPosted is never set False, so every path that returns gives True. That includes
@@ -743,7 +743,7 @@ Public Class bSafeCustody
                             ' The income record is written only after both vouchers are inserted.
                             ' It carries the charge stored on the receipt and the
                             ' system-calculated charge side by side.
-                            Call AddRecToIncomeLekage(1, .BranchCode, .TrnDate, .TrnAuto, Me.AcNo, lPlAc, .CrDr, .Particulars, Common.enuCharges.SafeCustody, Me.ChargesPattern, _
+                            Call AddRecToIncomeLekage(1, .BranchCode, .TrnDate, .TrnAuto, Me.AcNo, lPlAc, .CrDr, .Particulars, EnumCharges.ChargesEnum.chgSafeCustody, Me.ChargesPattern, _
                                     Me.ChargesSubPattern, Me.SysCalcCharges, Me.Charges)
                         End If
                     End If
@@ -800,7 +800,7 @@ Public Class bSafeCustody
         Try
             lstrChgDescr = ""
             objChgMaster = New bChargesMaster
-            If objChgMaster.GetRecord(Common.enuCharges.SafeCustody) = True Then
+            If objChgMaster.GetRecord(EnumCharges.ChargesEnum.chgSafeCustody) = True Then
                 lstrChgDescr = objChgMaster.Description
             End If
             objChgSubPattern = New bChargesSubPattern

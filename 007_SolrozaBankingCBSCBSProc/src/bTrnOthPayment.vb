@@ -559,4 +559,21 @@ ExitFunction:
    End Sub
 
 
+   ' No file sets or names a day book account: none is configured here (plain value, 0).
+   Private Const gDayBookAc As Double = 0
+
+   ''' <summary>
+   ''' Returns 1 when pAcNo has an AccountMaster row and 0 when it has none (or pAcNo is 0).
+   ''' </summary>
+   ' Plain form written from its one caller (InsertUpdateRecord), which only tests the result for > 0.
+   Private Function GetAcMasAuto(ByVal pAcNo As Double) As Integer
+      Try
+         If pAcNo = 0 Then Return 0
+         Dim dt As DataTable = New dAccountMaster().GetRecord(CLng(pAcNo))
+         If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then Return 1
+         Return 0
+      Catch ex As Exception
+         Throw LANVOVEXError(ex, "GetAcMasAuto", gModuleName)
+      End Try
+   End Function
 End Class

@@ -576,6 +576,17 @@ Public Class dTrnRemitDetails
 
     End Function
 
+    ' Plain form: no file tells how the AUCB ASCII list differs, so it returns the issue-register
+    ' list of GetListForDDIssueRegisterPrinting; mWorkingDate is taken but not used (guessed).
+    Public Function GetListForDDAsciiAUCB(ByVal mFormtype As GenerateAsciiFile, ByVal iBranchId As Integer, ByVal dblDDAcNo As Double, ByVal SUBTRCODE As String, ByRef AdviceType As BCPOStatusEnum, ByVal vStartDate As Object, _
+            ByVal vEndDate As Object, ByRef BankSelection As BankSelectionEnum, ByVal lngRemBranchCode As Integer, ByVal mWorkingDate As Object) As DataTable
+        Try
+            Return GetListForDDIssueRegisterPrinting(mFormtype, iBranchId, dblDDAcNo, SUBTRCODE, AdviceType, vStartDate, vEndDate, BankSelection, lngRemBranchCode)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "GetListForDDAsciiAUCB", gModuleName, True)
+        End Try
+    End Function
+
     Public Function GetMin_MaxInstrNoForDD_PO(ByVal strAlphaCode As String, ByVal pBranchId As Integer, ByVal pAcno As Double, Optional ByRef vMin_Max As Short = 1) As Integer
         Dim sSql As String
 
