@@ -422,7 +422,7 @@ LoopForward:
                 ' Interest on the withdrawn amount runs at the deposit's own rate, from no earlier
                 ' than the deposit date up to the provision date.
                 If pFromDate < DepositDate Then pFromDate = DepositDate
-                decInt = GetInterest(TDNatureEnum.PrematureWithdrawal, Scheme, pAmount, 0, 0, pFromDate, ProvisionDate, InterestRate, InterestIndicator, InterestFrequency)
+                decInt = GetInterest(TDNatureEnum.PrematureWithdrawal, Scheme, pAmount, 0, 0, pFromDate, ProvisionDate, InterestRate, InterestIndicator, InterestFrequency, IIf(IsDBNull(InterestReference) Or InterestReference = 0, False, True))
                 If decInt <> 0 Then
                     objDepositmaster = New dDepositmaster
                     ' Year-to-date interest is reduced by that amount but not below zero: 1200

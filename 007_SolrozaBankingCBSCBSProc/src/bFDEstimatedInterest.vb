@@ -419,7 +419,7 @@ Public Class bFDEstimatedInterest
             cFD = New bDepositMaster
             mTotalAmount = CDbl(DepositAmount)
 
-            xI = DateDiff(DateInterval.Month, DepositDate, (MaturityDate), WeekOfYear:=1) + 1
+            xI = DateDiff(DateInterval.Month, DepositDate, CDate(MaturityDate), WeekOfYear:=FirstWeekOfYear.Jan1) + 1
 
             I = 0
 
@@ -450,17 +450,17 @@ Public Class bFDEstimatedInterest
                     ' Counts calendar-month boundaries crossed, then adds the leftover days from
                     ' the start date moved on by that many months. Example: 15 May to 30 June
                     ' gives 1 month, and 15 June to 30 June gives 15 days.
-                    mMonths = DateDiff(DateInterval.Month, CDate(Pdd), CDate(ldd), WeekOfYear:=1)
+                    mMonths = DateDiff(DateInterval.Month, CDate(Pdd), CDate(ldd), WeekOfYear:=FirstWeekOfYear.Jan1)
 
                     ' A full 1 April to 31 March span ends one day later here, so the year closes
                     ' on a whole-month count. Example: 11 months take 1 April to 1 March, and 1
                     ' March up to the next 1 April adds 31 days.
                     If CDate(Pdd).Day = 1 And Month(CDate(Pdd)) = 4 And CDate(ldd).Day = 31 And Month(CDate(ldd)) = 3 Then
-                        mDays = DateDiff(DateInterval.Day, DateAdd(DateInterval.Month, mMonths, CDate(Pdd)), CDate(ldd).AddDays(1), WeekOfYear:=1)
+                        mDays = DateDiff(DateInterval.Day, DateAdd(DateInterval.Month, mMonths, CDate(Pdd)), CDate(ldd).AddDays(1), WeekOfYear:=FirstWeekOfYear.Jan1)
                     ElseIf ldd = MaturityDate Then
-                        mDays = DateDiff(DateInterval.Day, DateAdd(DateInterval.Month, mMonths, CDate(Pdd)), CDate(ldd), WeekOfYear:=1)
+                        mDays = DateDiff(DateInterval.Day, DateAdd(DateInterval.Month, mMonths, CDate(Pdd)), CDate(ldd), WeekOfYear:=FirstWeekOfYear.Jan1)
                     Else
-                        mDays = DateDiff(DateInterval.Day, DateAdd(DateInterval.Month, mMonths, CDate(Pdd)), CDate(ldd), WeekOfYear:=1)
+                        mDays = DateDiff(DateInterval.Day, DateAdd(DateInterval.Month, mMonths, CDate(Pdd)), CDate(ldd), WeekOfYear:=FirstWeekOfYear.Jan1)
                     End If
                     cFD.BranchCode = BranchCode
                     ' Only the full April-March span passes the day after the due date as its end

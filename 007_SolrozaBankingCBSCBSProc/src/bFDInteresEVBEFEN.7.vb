@@ -131,7 +131,7 @@ Partial Public Class bFDInteresEVBEFEN
             ' cleared afterwards.
             vblnIsCalledFromDayBegin = True
             mvarBlnIsForPreMatPay = pblnIsForPreMatPay
-            Dim lTmpActype As Short = gActypeFromAcno(pAcNo)
+            Dim lTmpActype As Short = gAccountType(pAcNo)
             Dim lTmpBranchCode As Integer = gBranchCode(pAcNo)
 
             PartyEffect = pGivePartyEffect

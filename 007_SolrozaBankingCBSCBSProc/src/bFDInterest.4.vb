@@ -568,9 +568,9 @@ ship_rdate:
                                             ' first. At 10% on interest 1,000 with FiscalAmount
                                             ' 500 this gives 150, against 100 when YearlyTax is
                                             ' set.
-                                            decTDSAmount = RoundOff(decTotIntApp * sngTDSRate / 100)
+                                            decTDSAmount = RoundOff(decTotIntApp * sngTDSRate / 100, 1)
                                         Else
-                                            decTDSAmount = RoundOff((decTotIntApp + objDeposit.FiscalAmount) * sngTDSRate / 100)
+                                            decTDSAmount = RoundOff((decTotIntApp + objDeposit.FiscalAmount) * sngTDSRate / 100, 1)
                                         End If
                                         vCurBrTaxPaid = vCurBrTaxPaid + decTDSAmount
                                         blnIsTDSProjection = True
@@ -591,9 +591,9 @@ ship_rdate:
                                                 'TDS calculated without including the yearly tax amount
 
                                                 If objDeposit.YearlyTax <> 0 Then
-                                                    decTDSAmount = RoundOff(decTotIntApp * sngTDSRate / 100)
+                                                    decTDSAmount = RoundOff(decTotIntApp * sngTDSRate / 100, 1)
                                                 Else
-                                                    decTDSAmount = RoundOff((decTotIntApp + objDeposit.FiscalAmount) * sngTDSRate / 100)
+                                                    decTDSAmount = RoundOff((decTotIntApp + objDeposit.FiscalAmount) * sngTDSRate / 100, 1)
                                                 End If
                                                 vCurBrTaxPaid = vCurBrTaxPaid + decTDSAmount
                                                 blnIsTDSProjection = True
@@ -614,9 +614,9 @@ ship_rdate:
                                                 'Yearly tax >0 then FiscalAmount is not minused from decTotIntApp before calculating ITAX
 
                                                 If objDeposit.YearlyTax <> 0 Then
-                                                    decTDSAmount = RoundOff(decTotIntApp * sngTDSRate / 100)
+                                                    decTDSAmount = RoundOff(decTotIntApp * sngTDSRate / 100, 1)
                                                 Else
-                                                    decTDSAmount = RoundOff((decTotIntApp + objDeposit.FiscalAmount) * sngTDSRate / 100)
+                                                    decTDSAmount = RoundOff((decTotIntApp + objDeposit.FiscalAmount) * sngTDSRate / 100, 1)
                                                 End If
                                                 vCurBrTaxPaid = vCurBrTaxPaid + decTDSAmount
                                                 blnIsTDSProjection = True

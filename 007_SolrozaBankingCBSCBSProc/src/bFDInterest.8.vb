@@ -210,7 +210,7 @@ Partial Public Class bFDInterest
             ' CalculateInt and cleared after it.
             vblnIsCalledFromDayBegin = True
             mvarBlnIsForPreMatPay = pblnIsForPreMatPay
-            X = fGetAcType(pAcNo)
+            X = gAccountType(pAcNo)
             vii = gBranchCode(pAcNo)
             PartyEffect = pGivePartyEffect
 

@@ -180,7 +180,7 @@ Partial Public Class bFDInterest_Old
 
             mvarBlnIsForPreMatPay = pblnIsForPreMatPay
 
-            vAcType = GetSchemeCode(pAcNo)
+            vAcType = gAccountType(pAcNo)
             vBranchCode = gBranchCode(pAcNo)
 
 

@@ -686,10 +686,10 @@ Public Class bFDODActivation
       ratebr = New bAccountTypeBr
       'Denominated Currency of the account 
       sAcCurrency = gAcCurrency(Acno)
-      If AccTypeRate.GetRecord(gActype(Acno), sAcCurrency) Then
+      If AccTypeRate.GetRecord(gAccountType(Acno), sAcCurrency) Then
         FDODDiffIntRate = AccTypeRate.FDODDiffIntRate
       End If
-      If ratebr.GetRecord(gActype(Acno), (BranchCode), sAcCurrency, True) Then
+      If ratebr.GetRecord(gAccountType(Acno), (BranchCode), sAcCurrency, True) Then
         MinDebitIntRate = ratebr.MinDebitInterestRate
         MaxDebitIntRate = ratebr.MaxDebitInterestRate
       End If

@@ -563,7 +563,7 @@ Public Class bFDReprint
             lBankDeposit = New bDepositMaster
             lFDReprint = New bFDReprint
             lAccountType = New bAccountType
-            lngAcType = GetAccountType(Acno)
+            lngAcType = gAccountType(Acno)
             ' The deposit checks run only when the deposit record exists. A missing deposit adds
             ' its own message, and the later checks still run.
             If lBankDeposit.GetRecord(Acno, DepositNo, Nothing) Then

@@ -4,7 +4,6 @@ Option Explicit On
 Imports iCBSData.CBSDAL
 Imports Solroza.Banking.CBS.Enums
 
-Imports Solroza.Banking.CBS.Enums
 
 Partial Public Class bFriTrans
     Inherits BusinessCommon
@@ -152,8 +151,6 @@ Partial Public Class bFriTrans
 
     End Function
 
-    Public Delegate Sub AcNoUnderProcessEventHandler(ByVal pdblAcNo As Double)
-    Public Delegate Sub ProcessNameEventHandler(ByVal pProcessStr As String)
 
 End Class
 

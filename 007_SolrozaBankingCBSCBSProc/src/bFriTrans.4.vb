@@ -255,7 +255,7 @@ Partial Public Class bFriTrans
 							
 							' DrInterestApplDate is stamped only when base interest is posted.
 							' BackDatedInterest starts from the latest of the application dates.
-							dTemp.OpenDataTable("update accountmaster set DrInterestApplDate = '" & WorkingDate.ToString(SQLDATEFORMAT()) & "' where acno = " & .Acno, , , True)
+							dTemp.OpenDataTable("update accountmaster set DrInterestApplDate = '" & WorkingDate.ToString(SQLDATEFORMAT()) & "' where acno = " & .Acno, Nothing, , True)
 							
 							'DT Insertion  -----------------------------------------------------------------------------------------------------
 							Acno = objDaily.Accounts.AccountType.InterestReceivedAccount

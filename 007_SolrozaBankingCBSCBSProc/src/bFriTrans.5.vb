@@ -26,7 +26,7 @@ Partial Public Class bFriTrans : Inherits BusinessCommon
 			FriTransTable = False
 			FriTrnID = 99
 			blnMarkToGL = objBankParameters.CheckBalanceForPendingCharges
-			dtNewDate.InitialisePendingCharges(_NodeID)
+			dtNewDate.InitialisePendingCharges()
 			rsMain = dtNewDate.GetRecordPendingChargesAtCredit(blnMarkToGL)
 			For Each rsPendingCharges In rsMain.Rows
 				objAcc = objDaily.Accounts
@@ -174,8 +174,8 @@ NextData:
 						.TrnType = 3
 						.VoucherType = Enums.EnumClass.VoucherTypesEnum.Transfer
 						.VoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.Transfer
-						.EntryNode = _NodeID
-						.AuthorisationNode = _NodeID
+						.EntryNode = mvarNodeID
+						.AuthorisationNode = mvarNodeID
 						.EntryTime = Now
 						.AuthorisationTime = Now
 						.OperatorID = UserId
@@ -281,8 +281,8 @@ NextData:
 						.VoucherType = Enums.EnumClass.VoucherTypesEnum.Transfer
 						.VoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.Transfer
 						.TrnType = 3
-						.EntryNode = _NodeID
-						.AuthorisationNode = _NodeID
+						.EntryNode = mvarNodeID
+						.AuthorisationNode = mvarNodeID
 						.EntryTime = Now
 						.AuthorisationTime = Now
 						.OperatorID = UserId

@@ -29,8 +29,8 @@ Partial Public Class bTrnFixedDeposit
             InterestRate = IIf(IsDBNull(rsMain.Rows(0)("InterestRate")), 0, rsMain.Rows(0)("InterestRate"))
             TDSAmount = IIf(IsDBNull(rsMain.Rows(0)("TDSAmount")), 0, rsMain.Rows(0)("TDSAmount"))
             NetPayable = IIf(IsDBNull(rsMain.Rows(0)("NetPayable")), 0, rsMain.Rows(0)("NetPayable"))
-            RemainingAmountPayReceive = IIf(IsDBNull(rsMain.Rows(0)("RemainingAmountPayReceive")), 0, rsMain.Rows(0)("RemainingAmountPayReceive"))
-            RemainingAmountMode = IIf(IsDBNull(rsMain.Rows(0)("RemainingAmountMode")), 0, rsMain.Rows(0)("RemainingAmountMode"))
+            mvarRemainingAmountPayReceive = IIf(IsDBNull(rsMain.Rows(0)("RemainingAmountPayReceive")), 0, rsMain.Rows(0)("RemainingAmountPayReceive"))
+            mvarRemainingAmountMode = IIf(IsDBNull(rsMain.Rows(0)("RemainingAmountMode")), 0, rsMain.Rows(0)("RemainingAmountMode"))
             RemainingAmount = IIf(IsDBNull(rsMain.Rows(0)("RemainingAmount")), 0, rsMain.Rows(0)("RemainingAmount"))
             TokenID = IIf(IsDBNull(rsMain.Rows(0)("TokenID")), "", rsMain.Rows(0)("TokenID")) 'Not Needed here
             RemainingAmountAcno = IIf(IsDBNull(rsMain.Rows(0)("RemainingAmountAcno")), 0, rsMain.Rows(0)("RemainingAmountAcno"))

@@ -272,7 +272,7 @@ Partial Public Class bTrnFixedDeposit
         Dim ldTrnFD As dTrnFixedDeposit
         Try
             ldTrnFD = New dTrnFixedDeposit
-            Return ldTrnFD.GetUnAuthorisedRenewalList(pBranchCode, Nothing)
+            Return ldTrnFD.GetUnAuthorisedRenewalList(pBranchCode)
 
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetUnAuthorisedRenewalList", g_modName)

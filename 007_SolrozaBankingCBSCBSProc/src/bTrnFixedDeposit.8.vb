@@ -236,7 +236,7 @@ Partial Public Class bTrnFixedDeposit
                         CStr(EffDate) & ChrW(28) & _
                         CStr(ChequeNumber) & ChrW(28) & _
                         CStr(TrnAmount) & ChrW(28)
-                    .InsertUpdateRecord()
+                    .InsertUpdateRecord(DataUpdateEnum.Insert)
                 End With
             End With
             Exit Function
@@ -287,7 +287,7 @@ ByVal pOpr As Integer) As Boolean
                     AddInPrintQueue = True
                     .CorrNode = AuthorisationNode
 
-                    If .InsertUpdateRecord = True Then
+                    If .InsertUpdateRecord(DataUpdateEnum.Insert) = True Then
                         AddInPrintQueue = True
                     Else
                         AddInPrintQueue = False

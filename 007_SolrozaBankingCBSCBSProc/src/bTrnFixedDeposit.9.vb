@@ -290,4 +290,31 @@ Partial Public Class bTrnFixedDeposit
         End Try
 
     End Function
+
+    ' Plain form: the code holds no fuller renewal authorisation; this authorises the renewal row (as PassRejectExtension does) and moves its liens to the new deposit.
+    Private Function AuthoriseRenewal(ByVal pntPassReject As TransactionPassRejectEnum, ByVal pBranchCode As Integer, ByVal pTrnDate As Date, ByVal pAuto As Integer, ByVal pnSpr As Integer, ByVal pNodeID As Short, ByVal pDailyAuto As Integer) As Boolean
+        Dim objTrnFixedDeposit As CBSData.dTrnFixedDeposit
+        Try
+            If Not GetRecord(pBranchCode, pTrnDate, pAuto) Then Return False
+            Supervisor = pnSpr
+            AuthorisationNode = pNodeID
+            If pntPassReject = TransactionPassRejectEnum.Pass Then
+                Authorised = AuthorisationStatusEnum.AuthorisationComplete
+            Else
+                Authorised = 9
+            End If
+            ' Saved through the data class: InsertUpdateRecord would call this method again.
+            FillRs()
+            objTrnFixedDeposit = New CBSData.dTrnFixedDeposit
+            If Not objTrnFixedDeposit.InsertUpdateRecord(rsMain) Then Return False
+            If pntPassReject = TransactionPassRejectEnum.Pass Then
+                MarkLienForrenewal(Acno, DepositNumber, CShort(RenewDepNo))
+            End If
+            Return True
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "AuthoriseRenewal", g_modName)
+        Finally
+            objTrnFixedDeposit = Nothing
+        End Try
+    End Function
 End Class

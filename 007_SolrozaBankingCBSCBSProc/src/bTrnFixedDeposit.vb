@@ -9,6 +9,9 @@ Imports Solroza.Banking.CBS.Data.PostGres
 Partial Public Class bTrnFixedDeposit
     Inherits BusinessCommon
 
+    ' Field separator of voucher particulars: ChrW(28), as PostVoucherForFDIntPayReversal writes them.
+    Private Const FldDelim As Integer = 28
+
     ''' <summary>
     ''' This part of the class only holds state. No setter validates or cross-checks its value, so
     ''' ranges and consistency between fields must be enforced by the code that sets or reads them.

@@ -1,0 +1,7 @@
+''' <summary>
+''' Business object of the interest run. bDepositMaster's extension, conversion and due-date
+''' checks declare it but call no member of it yet.
+''' </summary>
+Public Class bInterestRun
+    Inherits BusinessCommon
+End Class
