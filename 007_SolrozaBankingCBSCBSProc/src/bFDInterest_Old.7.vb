@@ -312,10 +312,10 @@ Partial Public Class bFDInterest_Old
                 If GetBankNature() = BankNatureEnum.AlviRel Then
                     fGetMultipleIntAplAc = .FetchIntMatPayAcNoPctForLienAc(pAcNo, objDeposit.DepositNumber, lblnIsLien)
                     If lblnIsLien = False Then
-                        fGetMultipleIntAplAc = .FetchIntMatPayAcNoPct(pAcNo, objDeposit.DepositNumber, True)
+                        fGetMultipleIntAplAc = .FetchIntMatPayAcNoPct(pAcNo, objDeposit.DepositNumber, True, False)
                     End If
                 Else
-                    fGetMultipleIntAplAc = .FetchIntMatPayAcNoPct(pAcNo, objDeposit.DepositNumber, True)
+                    fGetMultipleIntAplAc = .FetchIntMatPayAcNoPct(pAcNo, objDeposit.DepositNumber, True, False)
                 End If
             End With
         Catch ex As Exception

@@ -253,7 +253,7 @@ Public Class bFDStock
 
             If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' Only an insert stamps the entry date. An edit keeps the date that was loaded.
-                EntryDate = FetchWorkingDate()
+                EntryDate = gWorkingDateOfHO()
                 ' FillRs fills Rows(0), so this new row is the one written only when the key-0
                 ' load returned no rows.
                 rsMain.Rows.Add(rsMain.NewRow)

@@ -155,7 +155,7 @@ Public Class bForexIFace
                 AcTypeBrPassingInd = CInt(IIf(IsDBNull(.Rows(0)("AcTypeBrPassingInd")), 0, .Rows(0)("AcTypeBrPassingInd")))
             End With
         Catch ex As Exception
-            Throw vstlError(ex, "FillProperties", g_modName)
+            Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
     End Function
 
@@ -181,7 +181,7 @@ Public Class bForexIFace
             DrawingPower = Val(arrLimit(1))
             Return True
         Catch ex As Exception
-            Throw vstlError(ex, "GetLimitDetails", g_modName)
+            Throw LANVOVEXError(ex, "GetLimitDetails", g_modName)
         End Try
     End Function
 
@@ -194,7 +194,7 @@ Public Class bForexIFace
             aAccountMaster.GetShadowBalances(Acno, ShadowCr, ShadowDr)
             aAccountMaster = Nothing
         Catch ex As Exception
-            Throw vstlError(ex, "GetShadowCrDr", g_modName)
+            Throw LANVOVEXError(ex, "GetShadowCrDr", g_modName)
         End Try
     End Function
 
