@@ -70,9 +70,9 @@ Partial Public Class BusinessCommon
             Try
                 dsUsers = New dUsers
                 If blnFetchUserAlphaCode Then
-                    RstUsers = dsUsers.GetUserName_AlphaCode(pUserId, dUsers.UserFetchOpt.Alphacode)
+                    RstUsers = dsUsers.GetUserName_AlphaCode(pUserId, dUsers.UserFetchOpt.pFetchAlphaCode)
                 Else
-                    RstUsers = dsUsers.GetUserName_AlphaCode(pUserId, dUsers.UserFetchOpt.Name)
+                    RstUsers = dsUsers.GetUserName_AlphaCode(pUserId, dUsers.UserFetchOpt.pFetchName)
                 End If
                 If RstUsers.Rows.Count = 0 Then
                     Return Nothing

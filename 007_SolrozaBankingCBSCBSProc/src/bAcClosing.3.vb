@@ -1789,7 +1789,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                     AcstatusChangeHistoryrow("EntryTime") = Now
                     AcstatusChangeHistoryrow("EntryOpr") = ClosingOperator
                     AcstatusChangeHistoryrow("EntryNode") = pCloseNodeId
-                    AcstatusChangeHistoryrow("ChangeType") = dAccountFreez.AcStatusChangeType.AccountClosing
+                    AcstatusChangeHistoryrow("ChangeType") = dAccountFreez.AcStatusChangeType.AccountClose
                     AcstatusChangeHistoryrow("Supervisor") = pnSpr
                     AcStatusChangeHistoryTable.Rows.Add(AcstatusChangeHistoryrow)
                     oAccountFreez.AddInAcStatusChangeHistory(AcStatusChangeHistoryTable)

@@ -368,6 +368,29 @@ NotEligibleForAOS:
         End Try
     End Function
 
+    ' Plain form, following SaveNominees: the rates set on InterestRates are saved for this
+    ' account from pStartingDate; with pUpdateAccount the account record is saved as well. pHistory
+    ' is passed as Nothing by every caller and is not used.
+    Function SaveInterestDetails(ByVal iMode As AcAddEditEnum, ByVal pRateType As Short, ByVal pHistory As Object, ByVal pStartingDate As Object, ByVal pWorkingDate As Object, Optional ByVal pUpdateAccount As Boolean = True) As Boolean
+        Try
+            With InterestRates
+                .Acno = AcNo
+                .BranchCode = BranchCode
+                .RateType = pRateType
+                .StartingDate = pStartingDate
+                .WorkingDate = pWorkingDate
+                .Operator_Renamed = LastCorrectionOpr
+                SaveInterestDetails = .InsertUpdateRecord(IIf(iMode = AcAddEditEnum.Add, DataUpdateEnum.Insert, DataUpdateEnum.Update))
+            End With
+            If SaveInterestDetails And pUpdateAccount Then
+                SaveInterestDetails = InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
+            End If
+            Return SaveInterestDetails
+        Catch objExp As Exception
+            Throw LANVOVEXError(objExp, "SaveInterestDetails", gModuleName)
+        End Try
+    End Function
+
     ''' <summary>
     ''' Saves the signatory collection, and the signatory memo on the master record, under one
     ''' correction batch ID.

@@ -251,8 +251,7 @@ Public Class bBalances
         Try
             Dim objDBalances As New dBalances
 
-            ' This wrapper always passes basGen.UsedFor.Report.
-            GetOpBalOnDate = objDBalances.GetOpBalOnDate(pAcNo, pAsOn, basGen.UsedFor.Report)
+            GetOpBalOnDate = objDBalances.GetOpBalOnDate(pAcNo, pAsOn)
 
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetOpBalOnDate", gModuleName)
@@ -263,8 +262,8 @@ Public Class bBalances
         Try
             Dim objDBalances As New dBalances
 
-            ' This wrapper always passes basGen.UsedFor.Report, the same as GetOpBalOnDate.
-            GetRDInterestAsOnDate = objDBalances.GetRDInterestAsOnDate(pAcNo, pAsOn, basGen.UsedFor.Report)
+            ' The data layer takes no purpose argument (its third is the branch code), so none is passed.
+            GetRDInterestAsOnDate = objDBalances.GetRDInterestAsOnDate(pAcNo, pAsOn)
 
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetRDInterestAsOnDate", gModuleName)

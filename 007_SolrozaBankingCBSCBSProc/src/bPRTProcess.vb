@@ -538,6 +538,7 @@ Public Class bPRTProcess
                             While drrow("AcNo") = acno
                                 ' Dir$ hands over the bare file name, which must contain a dot for
                                 ' HeaderFtr.
+                                prtDataProcess.PrtRowNo = ii
                                 HeaderFtr(Dir$(PRTFileName), WorkingDate, CrTotal, DrTotal, intprt)
                                 intLineCount = intLineCount + 1
                                 ii = ii + 1
@@ -550,6 +551,7 @@ Public Class bPRTProcess
                                 ii = ii - 1
                             End If
                         Else
+                            prtDataProcess.PrtRowNo = ii
                             HeaderFtr(Dir$(PRTFileName), WorkingDate, CrTotal, DrTotal, intprt)
                             intLineCount = intLineCount + 1
                         End If

@@ -194,4 +194,38 @@ Partial Public Class bocc
         End Try
     End Function
 
+    ' Copies the validated clearing entry into the forward booking, dated for pForwardDate, with
+    ' the fields this class sets on the clearing entry.
+    Private Sub setForwardBookObjectValue(ByRef pForw As bForwardBooking, ByRef pTran As bClearingTransactions, ByVal pForwardDate As Date)
+        Try
+            With pForw
+                .BranchCode = pTran.BranchCode
+                .TrnDate = pTran.TrnDate
+                .ForwardBookDate = pForwardDate
+                .TrnType = pTran.TrnType
+                .CrDr = pTran.CrDr
+                .Amount = pTran.Amount
+                .Acno = pTran.Acno
+                .Particulars = pTran.Particulars
+                .LedgerNumber = pTran.LedgerNumber
+                .Operator_Renamed = pTran.OperatorID
+                .Supervisor = pTran.Supervisor
+                .VoucherTakenFrom = pTran.VoucherTakenFrom
+                .VoucherType = pTran.VoucherType
+                .EntryTime = pTran.EntryTime
+                .AuthorisationTime = pTran.AuthorisationTime
+                .AuthorisationNode = pTran.AuthorisationNode
+                .Authorised = pTran.Authorised
+                .BankCode = pTran.BankCode
+                .ClgBranch = pTran.ClgBranch
+                .ChequeNumber = pTran.ChequeNumber
+                .ChequeAlpha = pTran.ChequeAlpha
+                .ChequeDate = pTran.ChequeDate
+                .ClgType = pTran.ClgType
+                .EntryNode = pTran.EntryNode
+            End With
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "setForwardBookObjectValue", g_modName)
+        End Try
+    End Sub
 End Class

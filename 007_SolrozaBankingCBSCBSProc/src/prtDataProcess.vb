@@ -349,4 +349,182 @@ Module prtDataProcess
             mBusinessCommon = Nothing
         End Try
     End Function
+
+    ''' <summary>
+    ''' Index of the rs row being printed. bPRTProcess.openPrtFile sets it before each template line,
+    ''' because the Fill routines receive the whole table.
+    ''' </summary>
+    Public PrtRowNo As Integer
+
+    ' Plain form shared by the Fill routines (the per-letter variable lists are not in the code):
+    ' each template variable in myArray takes the value of the column of the same name, in any
+    ' case, from row PrtRowNo of rs. A missing column, row or DBNull leaves the value as it is.
+    Private Sub FillFromRow(ByRef rs As DataTable, ByVal RowNo As Integer, ByRef myArray(,) As String)
+        Dim k As Short
+        If rs Is Nothing OrElse RowNo < 0 OrElse RowNo > rs.Rows.Count - 1 Then Exit Sub
+        For k = 1 To UBound(myArray)
+            If Trim(myArray(k, 0)) = "" Then Exit For
+            If rs.Columns.Contains(Trim(myArray(k, 0))) Then
+                If Not IsDBNull(rs.Rows(RowNo)(Trim(myArray(k, 0)))) Then
+                    myArray(k, 2) = CStr(rs.Rows(RowNo)(Trim(myArray(k, 0))))
+                End If
+            End If
+        Next
+    End Sub
+
+    Public Sub FillVarBalanceConf(ByRef rs As DataTable, ByRef myArray(,) As String, ByRef WorkingDate As Object)
+        Try
+            FillFromRow(rs, PrtRowNo, myArray)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "FillVarBalanceConf", ModName)
+        End Try
+    End Sub
+
+    Public Sub FillLimitDpExcess(ByRef rs As DataTable, ByRef myArray(,) As String, ByRef WorkingDate As Object)
+        Try
+            FillFromRow(rs, PrtRowNo, myArray)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "FillLimitDpExcess", ModName)
+        End Try
+    End Sub
+
+    Public Sub FillStopRevAdv(ByRef rs As DataTable, ByRef myArray(,) As String, ByRef WorkingDate As Object)
+        Try
+            FillFromRow(rs, PrtRowNo, myArray)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "FillStopRevAdv", ModName)
+        End Try
+    End Sub
+
+    Public Sub FillFdRenAdv(ByRef rs As DataTable, ByRef myArray(,) As String, ByRef WorkingDate As Object)
+        Try
+            FillFromRow(rs, PrtRowNo, myArray)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "FillFdRenAdv", ModName)
+        End Try
+    End Sub
+
+    Public Sub FillInsuranceRen(ByRef rs As DataTable, ByRef myArray(,) As String, ByRef WorkingDate As Object)
+        Try
+            FillFromRow(rs, PrtRowNo, myArray)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "FillInsuranceRen", ModName)
+        End Try
+    End Sub
+
+    Public Sub FillSiExcute(ByRef rs As DataTable, ByRef myArray(,) As String, ByRef WorkingDate As Object)
+        Try
+            FillFromRow(rs, PrtRowNo, myArray)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "FillSiExcute", ModName)
+        End Try
+    End Sub
+
+    Public Sub FillMATOdDep(ByRef rs As DataTable, ByRef myArray(,) As String, ByRef WorkingDate As Object)
+        Try
+            FillFromRow(rs, PrtRowNo, myArray)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "FillMATOdDep", ModName)
+        End Try
+    End Sub
+
+    Public Sub FillIwdReturnMemo(ByRef rs As DataTable, ByRef myArray(,) As String, ByRef WorkingDate As Object)
+        Try
+            FillFromRow(rs, PrtRowNo, myArray)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "FillIwdReturnMemo", ModName)
+        End Try
+    End Sub
+
+    Public Sub FillVoucherPrint(ByRef rs As DataTable, ByRef myArray(,) As String, ByRef WorkingDate As Object)
+        Try
+            FillFromRow(rs, PrtRowNo, myArray)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "FillVoucherPrint", ModName)
+        End Try
+    End Sub
+
+    Public Sub FillFdAcknowlege(ByRef rs As DataTable, ByRef myArray(,) As String, ByRef WorkingDate As Object)
+        Try
+            FillFromRow(rs, PrtRowNo, myArray)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "FillFdAcknowlege", ModName)
+        End Try
+    End Sub
+
+    Public Sub FillFdIntAdv(ByRef rs As DataTable, ByRef myArray(,) As String, ByRef WorkingDate As Object)
+        Try
+            FillFromRow(rs, PrtRowNo, myArray)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "FillFdIntAdv", ModName)
+        End Try
+    End Sub
+
+    Public Sub FillTdsCerti(ByRef rs As DataTable, ByRef myArray(,) As String, ByRef WorkingDate As Object)
+        Try
+            FillFromRow(rs, PrtRowNo, myArray)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "FillTdsCerti", ModName)
+        End Try
+    End Sub
+
+    Public Sub FillLmtDocExpir(ByRef rs As DataTable, ByRef myArray(,) As String, ByRef WorkingDate As Object)
+        Try
+            FillFromRow(rs, PrtRowNo, myArray)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "FillLmtDocExpir", ModName)
+        End Try
+    End Sub
+
+    Public Sub FillThanksIntroducer(ByRef rs As DataTable, ByRef myArray(,) As String, ByRef WorkingDate As Object)
+        Try
+            FillFromRow(rs, PrtRowNo, myArray)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "FillThanksIntroducer", ModName)
+        End Try
+    End Sub
+
+    Public Sub FillAcBecomeNpa(ByRef rs As DataTable, ByRef myArray(,) As String, ByRef WorkingDate As Object)
+        Try
+            FillFromRow(rs, PrtRowNo, myArray)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "FillAcBecomeNpa", ModName)
+        End Try
+    End Sub
+
+    Public Sub FillLoanInstDue(ByRef rs As DataTable, ByRef myArray(,) As String, ByRef WorkingDate As Object)
+        Try
+            FillFromRow(rs, PrtRowNo, myArray)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "FillLoanInstDue", ModName)
+        End Try
+    End Sub
+
+    Public Sub FillUsedCheque(ByRef rs As DataTable, ByRef myArray(,) As String, ByRef WorkingDate As Object)
+        Try
+            FillFromRow(rs, PrtRowNo, myArray)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "FillUsedCheque", ModName)
+        End Try
+    End Sub
+
+    ' Plain form, as above; crTotal and DrTotal are left as they are, since the code holds no rule
+    ' for them.
+    Public Sub FillGeneralAdvice(ByRef rs As DataTable, ByRef myArray(,) As String, ByRef WorkingDate As Object, ByRef crTotal As Decimal, ByRef DrTotal As Decimal)
+        Try
+            FillFromRow(rs, PrtRowNo, myArray)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "FillGeneralAdvice", ModName)
+        End Try
+    End Sub
+
+    ' Plain form, as above; variables not found in rs are then taken from the first surety row.
+    Public Sub FillLODInstNotPaid(ByRef rs As DataTable, ByRef SubRs As DataTable, ByRef myArray(,) As String, ByRef WorkingDate As Object)
+        Try
+            FillFromRow(SubRs, 0, myArray)
+            FillFromRow(rs, PrtRowNo, myArray)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "FillLODInstNotPaid", ModName)
+        End Try
+    End Sub
 End Module

@@ -209,5 +209,6 @@ Public Class dAccountFreez : Inherits DataCommon
         AccountClose = 4
         DirectAccountClose = 5
         CustomerDeath = 6
+        CorrectionAuth = 7
     End Enum
 End Class
