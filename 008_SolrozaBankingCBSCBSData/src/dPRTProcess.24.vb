@@ -284,4 +284,84 @@ Partial Public Class dPRTProcess
     End Function
 #End Region
 
+#Region "Letters written from their callers"
+    Private Const LetterAddress As String = "select a.branchcode, a.acno, c.code as mcode, c.name, c.resaddress1, c.resaddress2, c.resaddress3, c.rescity, c.respin"
+
+    ' Plain form (the letter's own query is not in the code): accounts of the branch in the
+    ' account range whose interest rate rows start in the date range, with their credit grade and
+    ' new first-slab rate.
+    Public Function GetCreditGradeRateChange(ByVal BrCode As Short, ByVal mFromAcno As Double, ByVal mToAcno As Double, ByVal mFromDate As Date, ByVal mToDate As Date) As DataTable
+        Try
+            Return OpenParamTable(LetterAddress & ", ac.CreditGrade, i.RateType, i.StartingDate, i.Rate1" &
+                " from accounts a, customer c, accountcodes ac, IntRateMaster i" &
+                " where a.customernumber = c.code and ac.acno = a.acno and i.acno = a.acno and a.branchcode = @p0" &
+                " and a.acno between @p1 and @p2 and i.startingdate between @p3 and @p4 and " & GetIsNullForSQL() & "(a.status,0) <> 9" &
+                " order by a.acno", BrCode, mFromAcno, mToAcno, mFromDate, mToDate)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "GetCreditGradeRateChange", gModuleName, True)
+        End Try
+    End Function
+
+    ' Plain form: the nominees of accounts of the branch in the account range opened in the date
+    ' range, one row per nominee.
+    Public Function GetNominees(ByVal BrCode As Short, ByVal mFromAcno As Double, ByVal mToAcno As Double, ByVal mFromDate As Date, ByVal mToDate As Date) As DataTable
+        Try
+            Return OpenParamTable(LetterAddress & ", a.openingdate, n.nomineeno, n.name as NomineeName, n.birthdate as NomineeBirthDate" &
+                " from accounts a, customer c, nominees n" &
+                " where a.customernumber = c.code and n.acno = a.acno and a.branchcode = @p0" &
+                " and a.acno between @p1 and @p2 and a.openingdate between @p3 and @p4 and " & GetIsNullForSQL() & "(a.status,0) <> 9" &
+                " order by a.acno, n.nomineeno", BrCode, mFromAcno, mToAcno, mFromDate, mToDate)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "GetNominees", gModuleName, True)
+        End Try
+    End Function
+
+    ' Plain form: the auction entries (SecurityAuctionMst) of the branch in the account range
+    ' with auction dates in the range, not cancelled (status 9), for the intimation to customers.
+    Public Function GetGoldAuctionIntiToCust(ByVal BrCode As Short, ByVal mFromAcno As Double, ByVal mToAcno As Double, ByVal mFromDate As Date, ByVal mToDate As Date) As DataTable
+        Try
+            Return OpenParamTable(LetterAddress & ", sa.autono, sa.AuctionDate, sa.OutstandingBalance, sa.LoanAmount, sa.SecurityValue" &
+                " from SecurityAuctionMst sa, accounts a, customer c" &
+                " where sa.acno = a.acno and a.customernumber = c.code and sa.branchcode = @p0" &
+                " and sa.acno between @p1 and @p2 and sa.AuctionDate between @p3 and @p4 and " & GetIsNullForSQL() & "(sa.status,0) <> 9" &
+                " order by a.acno", BrCode, mFromAcno, mToAcno, mFromDate, mToDate)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "GetGoldAuctionIntiToCust", gModuleName, True)
+        End Try
+    End Function
+
+    ' Plain form: the ECS items of the date for the sub-member's sort code that carry a return
+    ' reason, with the reason text.
+    Public Function GetListForSubMemberReturn(ByVal pDate As Date, ByVal pDestSortCode As String) As DataTable
+        Try
+            Return OpenParamTable("select e.*, r.Descr as ReasonDescr from ecsrbifiledtl e left outer join ECSReturnReason r on e.reason = r.code" &
+                " where e.ECSTransDate = @p0 and e.DestSortCode = @p1 and " & GetIsNullForSQL() & "(e.reason,0) <> 0 order by e.DestAcno", pDate, pDestSortCode)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "GetListForSubMemberReturn", gModuleName, True)
+        End Try
+    End Function
+
+    ' Runs a query with the values bound in order to @p0, @p1, ...
+    Private Function OpenParamTable(ByVal sql As String, ByVal ParamArray pValues() As Object) As DataTable
+        Dim dt As New DataTable(TableName)
+        Dim cmd As Common.DbCommand = Nothing
+        Try
+            cmd = GetDataCommand(sql)
+            For i As Integer = 0 To pValues.Length - 1
+                Dim prm As Common.DbParameter = cmd.CreateParameter()
+                prm.ParameterName = "@p" & i
+                prm.Value = If(pValues(i), DBNull.Value)
+                cmd.Parameters.Add(prm)
+            Next
+            Using rd As Common.DbDataReader = cmd.ExecuteReader()
+                dt.Load(rd)
+            End Using
+            Return dt
+        Finally
+            If cmd IsNot Nothing Then cmd.Dispose()
+            cnClose()
+        End Try
+    End Function
+#End Region
+
 End Class
