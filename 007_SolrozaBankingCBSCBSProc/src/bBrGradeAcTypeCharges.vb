@@ -515,7 +515,7 @@ Public Class bBrGradeAcTypeCharges
         Dim dSBranchMast As DataTable
         Dim dbChgs As New dBrGradeAcTypeCharges
 
-        Dim bProduct As bSchemes
+        Dim bProduct As bAccountType
         Dim dr As DataRow
         Dim dcNewCol As DataColumn
         Dim changeHistory As bChangeHistory
