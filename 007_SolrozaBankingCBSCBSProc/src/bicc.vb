@@ -1891,7 +1891,7 @@ Public Class bicc
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0116") & vcRECORDDELIMITER & GetBusinessMessage(BusinessResource.TransResource, "Trn0117") & vcRECORDDELIMITER  'Cheque number cancelled / Cheque number is already cancelled
                         Return False
                     End If
-                    Select Case mChequeBook.ChequeStatus(CInt(pchqddnumber))
+                    Select Case mChequeBook.Status(CInt(pchqddnumber))
                         Case EnumClass.ChequeBookStatusEnum.IssuedforClearing, EnumClass.ChequeBookStatusEnum.ChequePaid
                             ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0885") & vcRECORDDELIMITER    'Cheque number already paid
                             Return False
