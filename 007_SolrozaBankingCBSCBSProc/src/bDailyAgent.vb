@@ -278,7 +278,7 @@ Public Class bDailyAgent
                     OrigLoginPSWEncrypted = ""
                 Else
                     OrigLoginPSWEncrypted = CStr(rsMain.Rows(0).Item("loginpsw"))
-                    mvarLoginPSW = CStr(IIf(IsDBNull(rsMain.Rows(0).Item("loginpsw")), "", New Solroza.General.clsFunctions().Decrypt3Des(CStr(rsMain.Rows(0).Item("loginpsw")), Solroza.General.clsFunctions.eSoftware.Banking)))
+                    mvarLoginPSW = CStr(IIf(IsDBNull(rsMain.Rows(0).Item("loginpsw")), "", New Solroza.General.clsFunctions().Decrypt3Des(CStr(rsMain.Rows(0).Item("loginpsw")), Solroza.General.clsFunctions.eSoftware.swCBS)))
                 End If
                 CommPatternForLien = CStr(IIf(IsDBNull(.Rows(0).Item("CommPatternForLien")), "", .Rows(0).Item("CommPatternForLien")))
                 CommSubPatternNoForLien = CStr(IIf(IsDBNull(.Rows(0).Item("CommSubPatternNoForLien")), "", .Rows(0).Item("CommSubPatternNoForLien")))
@@ -314,7 +314,7 @@ Public Class bDailyAgent
                     .Rows(0).Item("loginpsw") = IIf(OrigLoginPSWEncrypted = "", DBNull.Value, OrigLoginPSWEncrypted)
                 Else
                     lclsFunc = New Solroza.General.clsFunctions
-                    .Rows(0).Item("loginpsw") = CStr(lclsFunc.Encrypt3Des(LoginPSW, Solroza.General.clsFunctions.eSoftware.Banking))
+                    .Rows(0).Item("loginpsw") = CStr(lclsFunc.Encrypt3Des(LoginPSW, Solroza.General.clsFunctions.eSoftware.swCBS))
                     lclsFunc = Nothing
                 End If
                 .Rows(0).Item("CommPatternForLien") = IIf(CommPatternForLien = "", DBNull.Value, CommPatternForLien)
