@@ -211,6 +211,38 @@ Partial Public Class bDailyTransactions
         End Try
     End Function
 
+    ''' <summary>
+    ''' Deletes the voucher pRecordNo of pBranchId and pTrnDate for the deleting supervisor and node:
+    ''' the voucher is saved as deleted and rejected, and its balance effect is reversed through the
+    ''' UpdateDelete path of InsertUpdateRecord. False with ErrorStr when it is not found or is
+    ''' already authorised or rejected.
+    ''' </summary>
+    ' Plain form written from its caller DeleteTransferBatch, following MarkForDeletion and RejectTrn.
+    Private Function DeleteTrn(ByVal pBranchId As Integer, ByVal pTrnDate As Object, ByVal pRecordNo As Integer, ByVal pDelSpr As Integer, ByVal pDelNode As Integer) As Boolean
+        Try
+            If Not GetRecord(pBranchId, pTrnDate, pRecordNo, Nothing, Nothing) Then
+                ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0179") & "|"
+                Return False
+            End If
+            If (mvarStatus = 1) Then
+                ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0237") & "|"
+                Return False
+            End If
+            If (mvarAuthorised = 1) Then
+                ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0238") & "|"
+                Return False
+            End If
+            CorrectionTime = Now
+            CorrectionAuthoriser = pDelSpr
+            CorrectionNode = CShort(pDelNode)
+            DeleteFlag = 1
+            mvarStatus = 1
+            TrnProcessType = TransProcessEnum.UpdateDelete
+            Return InsertUpdateRecord(DataUpdateEnum.Update)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "DeleteTrn", g_modName)
+        End Try
+    End Function
     Public Function DeleteTransferBatch(ByVal pBranchId As Int32, ByVal pScrollID As Int32, ByVal pTrnDate As Object, ByVal pRecordNo As Integer, ByVal pDelOpr As Integer, ByVal pDelNode As Integer) As Boolean
         Dim vArr1, vArr2 As Object
         Dim intTrnAuto As Integer
