@@ -181,7 +181,7 @@ Partial Public Class bCashierTransactions
                 With MyChequeBook
                     ' The status of this leaf is looked up by its own number within the loaded
                     ' cheque book.
-                    Select Case MyChequeBook.Item(MyChequeBook.ChequeNumber)
+                    Select Case MyChequeBook.Status(MyChequeBook.ChequeNumber)
                         'Status Messages to be checked and Displayed
                         Case ChequeBookStatusEnum.ChqCancelled
                             'Cheque Has Been Already Cancelled
