@@ -254,8 +254,8 @@ ResumeHere:
                         .Amount = mIntRow.Item("Amount")
                         .VoucherType = VoucherTypesEnum.Transfer
                         .VoucherTakenFrom = ModuleTypesEnum.gDailyModule
-                        .OperatorID = [Operator]
-                        .Supervisor = [Operator]
+                        .OperatorID = Operator_Renamed
+                        .Supervisor = Operator_Renamed
                         .Authorised = 1
                         .BranchCode = mIntRow.Item("BranchCode")
                         .SystemGenerated = 1
@@ -281,8 +281,8 @@ ResumeHere:
                         .Amount = mIntRow.Item("Amount")
                         .VoucherType = VoucherTypesEnum.Transfer
                         .VoucherTakenFrom = ModuleTypesEnum.gDailyModule
-                        .OperatorID = [Operator]
-                        .Supervisor = [Operator]
+                        .OperatorID = Operator_Renamed
+                        .Supervisor = Operator_Renamed
                         .Authorised = 1
                         .BranchCode = mIntRow.Item("BranchCode")
                         .Particulars = " Interest Receive Reversal To Int.Paid A/c "

@@ -40,6 +40,8 @@ Partial Public Class bFDInteresEVBEFEN
     Private Const vcReccuring As String = "R"
     Private Const vcDailyDeposit As String = "D"
     Private Const vcCapitalNote As String = "C"
+    ' Deposit base type: 6, the value the older copy (bFDInterest_Old) passes in the same call.
+    Private Const vcDeposit As Short = 6
 
     'CumNonCumOptions
     Private Const vcCumDeposit As Short = 1
