@@ -66,7 +66,7 @@ Partial Public Class bFriTrans
 						AgainstClgInterest = 0
 						
 						With objInterestCalc
-							.FindIntForAcClosing(Acno, gBaseType(Acno), WorkingDate, lTransactionNature, BaseAmount, PenalAmount, OpInterestAmount)
+							.FindIntForAcClosing(Acno, gBaseType(Acno), WorkingDate, lTransactionNature, BaseAmount, PenalAmount, OpInterestAmount, Nothing, 0, 0)
 							
 							' Only the magnitude of BaseAmount is charged.
 							BaseAmount = Math.Abs(BaseAmount)
@@ -537,7 +537,7 @@ BalCharges:
 							
 							With objInterestCalc
 								''Logic for Intt after backdated correction
-								.FindIntForAcClosing(Acno, gBaseType(Acno), intFrom, tTransactionNature, OpBalDrOld, CleBalDrOld, CleBalCrOld, rsTemp("ValueDate")) 'for calculating interest as on date of correctional transaction
+								.FindIntForAcClosing(Acno, gBaseType(Acno), intFrom, tTransactionNature, OpBalDrOld, CleBalDrOld, CleBalCrOld, rsTemp("ValueDate"), 0, 0) 'for calculating interest as on date of correctional transaction
 								OpBalDrOld = Math.Abs(OpBalDrOld)
 								' Natures below PenalBaseInterestForBackDatedInt count as credit
 								' interest, and the rest as debit interest. This is the same
