@@ -465,4 +465,19 @@ AAA:                .BranchCode = BranchCode
             dTrnFDObj = Nothing
         End Try
     End Function
+
+    ' Plain form: 1 when the account is of the daily-deposit (pigmy) scheme, base type 6 with scheme nature "D" as dAccountType.GetAcTypeForDailyDeposit selects it; else 0.
+    Private Function gPigmy(ByVal pAcNo As Double) As Short
+        Dim oAccount As New bAccounts
+        Try
+            If oAccount.GetRecord(pAcNo) AndAlso oAccount.AccountType.GetRecord(oAccount.AcType, oAccount.CurrencyCode) Then
+                If oAccount.AccountType.BaseType = 6 AndAlso UCase(oAccount.AccountType.SchemeNature) = "D" Then Return 1
+            End If
+            Return 0
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "gPigmy", g_modName)
+        Finally
+            oAccount = Nothing
+        End Try
+    End Function
 End Class
