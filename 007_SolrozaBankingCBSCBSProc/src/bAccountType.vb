@@ -150,6 +150,23 @@ Partial Public Class bAccountType
         End Try
     End Function
 
+    ''' <summary>
+    ''' Writes the properties over the row GetRecord loaded and saves it; the callers only update.
+    ''' False when nothing is loaded.
+    ''' </summary>
+    Public Function InsertUpdateRecord(ByVal UpdateMode As DataUpdateEnum) As Boolean
+        Dim objData As New CBSData.dAccountType
+        Try
+            If rsMain Is Nothing OrElse rsMain.Rows.Count = 0 Then Return False
+            FillRs()
+            InsertUpdateRecord = objData.InsertUpdateRecord(rsMain)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
+        Finally
+            objData = Nothing
+        End Try
+    End Function
+
     Public Function GetBaseType(ByVal AcType As Short, Optional ByVal CurrencyCode As String = "") As Short
         Return New CBSData.dAccountType().GetBaseType(AcType, CurrencyCode)
     End Function

@@ -632,6 +632,27 @@ Public Class bTDSMaster
     End Function
 
     ''' <summary>
+    ''' Saves the TDS row. On Insert, or when nothing is loaded, a new row is added to the table
+    ''' that GetRecord(0) gives; otherwise the loaded row is written over.
+    ''' </summary>
+    Public Function InsertUpdateRecord(ByVal UpdateMode As DataUpdateEnum) As Boolean
+        Const pModule As String = "InsertUpdateRecord"
+        Dim objData As New dTDSMaster
+        Try
+            If rsMain Is Nothing OrElse UpdateMode = DataUpdateEnum.Insert Then
+                rsMain = objData.GetRecord(0)
+                rsMain.Rows.InsertAt(rsMain.NewRow, 0)
+            End If
+            FillRs()
+            InsertUpdateRecord = objData.InsertUpdateRecord(rsMain)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, pModule, g_modName)
+        Finally
+            objData = Nothing
+        End Try
+    End Function
+
+    ''' <summary>
     ''' Converts through each currency's NotRate: amount * transaction NotRate / branch NotRate. For
     ''' example, 100 at NotRate 75 against a branch NotRate of 1 gives 7500, and pOutNotRate returns
     ''' 75.

@@ -24,7 +24,6 @@ Partial Public Class uDailyTransactions
         Dim rsLoanDetails As New DataTable
         Dim objLoanDetails As New dLoanDetails
         Dim objLoanRepaymentSch As New bLoanRepaymentsSchedule
-        Dim objLoanReceipt As bLoanReceipt
         Dim objLoanDisb As New bDisbursementSchedule
         Dim strBankType As Solroza.Banking.CBS.Enums.EnumClass.BankNatureEnum
         Dim blnReturnedValue As Boolean

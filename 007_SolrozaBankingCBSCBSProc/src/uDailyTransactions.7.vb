@@ -341,7 +341,7 @@ NextSrl2:
             Else
                 m_AccountType = New bAccountTypeBr
                 With m_AccountType
-                    aNawalog = .GetRecord(mvarAcNo, IncludeClosedAccounts:=True, CurrencyCode:=Accounts.CurrencyCode)
+                    aNawalog = .GetRecord(gAccountType(mvarAcNo), gBranchCode(mvarAcNo), Accounts.CurrencyCode)
                     ' If no account type record is found, no minimum, maximum or multiple rule
                     ' applies and the result stays True.
                     If aNawalog Then
