@@ -163,6 +163,8 @@ Public Class EnumClass
         EditPowerOfAttorney
         CurrentAccount
         cfNone
+        Not_Done_Yet
+        DailyDeposit
     End Enum
 
     Public Enum AccountOperationModeEnum
@@ -266,6 +268,7 @@ Public Class EnumClass
         asMatured
         asPartialFreezed
         asTransactionStopped
+        Deleted
     End Enum
 
     Public Enum AccountTypeEnum
@@ -858,6 +861,14 @@ Public Class EnumClass
         CydeNex
         Overseas
         NonScheduledUCB
+        MCB
+        AP
+        Nationalised
+        SBBank
+        BranchBanking
+        CBIBankGroup
+        ELockerRent
+        EBank
     End Enum
 
     Public Enum BankNatureEnum
@@ -1829,11 +1840,13 @@ Public Class EnumClass
         gChqCancelled
         gChqIssued
         gChqUsed
+        Found
     End Enum
 
     Public Enum ChequeStatusEnum
         Canceled
         NotCleared
+        Deleted
     End Enum
 
     Public Enum ChequeTypeEnum
@@ -2007,6 +2020,7 @@ Public Class EnumClass
         WithdrawalAmount
         BaseTypeMonthBelowAmtToSingleVch
         LockerCashDeposit
+        CashWDTotAmount
     End Enum
 
     Public Enum ChgCalcBasisEnum
@@ -2140,6 +2154,7 @@ Public Class EnumClass
         NotClearingType
         HighValue_Clg
         CTS
+        Instruments_Credit
     End Enum
 
     Public Enum ClearingVchrTypeEnum
@@ -2297,6 +2312,10 @@ Public Class EnumClass
         Charges
         PLEntry
         LedgerTransfr
+        DebitTransfer
+        CreditWithInDebitAc
+        RefInterestPaid
+        RefTDS
     End Enum
 
     Public Enum DataBaseTypeEnum
@@ -3376,6 +3395,7 @@ Public Class EnumClass
         EqualInstallment
         Varying
         EQUATED_PRINCIPAL_AMOUNT
+        DIMINISHING
     End Enum
 
     Public Class ImpDailyAscii
@@ -3420,6 +3440,8 @@ Public Class EnumClass
 
     Public Enum InterestIndEnum
         Recovery
+        CreditBalance
+        AlternateDrCr
     End Enum
 
     Public Enum InterestIndicatorEnums
@@ -4039,6 +4061,7 @@ Public Class EnumClass
         eOCSIICPayment
         mtNegotiatedInstruments
         mtNewDeposits
+        vchPassing
     End Enum
 
     Public Enum myListOptions
@@ -5230,6 +5253,7 @@ Public Class EnumClass
         TDSView
         TDSPayToGov
         AddTDSForPassbookHolder
+        TDSApplyFromIntApply
     End Enum
 
     Public Enum TernaryEnum
@@ -5238,6 +5262,7 @@ Public Class EnumClass
 
     Public Enum TokenStatusEnum
         eToken
+        NotClosed
     End Enum
 
     Public Enum TransactionAccountEnum
@@ -5571,6 +5596,7 @@ Public Class EnumClass
         NotDefined
         Lien_Debit
         Lien_Credit
+        Supplementary
     End Enum
 
     Public Enum TransactionPassRejectEnum
@@ -5601,6 +5627,8 @@ Public Class EnumClass
 
     Public Enum TransactionsTypeEnum
         BookTransfer
+        IntAppl
+        DividendPaid
     End Enum
 
     Public Enum TransactionType
@@ -5702,6 +5730,7 @@ Public Class EnumClass
         LoanRev
         BranchTrans
         Cash
+        Commission
     End Enum
 
     Public Enum TransauthEnum
@@ -8105,6 +8134,133 @@ Public Class EnumClass
         OutStandingType
     End Enum
 
+
+    ' Enums that 007 callers use and no file held (wave 4, x7). Members in the order the code names them;
+    ' no values were given by the code.
+
+    Public Enum AccountOperationTypes
+        JointAcType1Operate
+        JoinAcType2Operate
+    End Enum
+
+    Public Enum AppropriationStatus
+        Revert
+    End Enum
+
+    Public Enum CashierWindowEnumClass
+        NotLive
+        LivewithoutcashReg
+        LivewithCashReg
+    End Enum
+
+    Public Enum ClearingType
+        None
+        Transfer
+        ReturnCheque
+    End Enum
+
+    Public Enum CummPostType
+        TypeBase
+    End Enum
+
+    Public Enum TransCummType
+        TypeBase
+    End Enum
+
+    Public Enum EInwardOutwardInd
+        eInward
+        eOutward
+    End Enum
+
+    Public Enum EcsStatus
+        ecsRejectedByApprover
+    End Enum
+
+    Public Enum ForwardBookingMergeStatus
+        Merged
+    End Enum
+
+    Public Enum LoanRepayBreakUpType
+        IntOnDemandType
+    End Enum
+
+    Public Enum MinBalAppOnDayBegBatchMode
+        BalAppOnDayBegin
+    End Enum
+
+    Public Enum ProgIds
+        AccountAuthorize
+        AccountReAuthorize
+    End Enum
+
+    Public Enum TaxCalcMethod
+        TaxAboveItsAChargesAmt
+    End Enum
+
+    Public Enum ThirdPartyProductStatus
+        TP_SENTTOCOMPANY
+    End Enum
+
+    Public Enum TranPendingType
+        withdrawn
+    End Enum
+
+    Public Enum TrnContraEnum
+        ConCashReceipt
+    End Enum
+
+    Public Enum VTypes
+        eOtherType
+        eGovernmentType
+        eLoanType
+        eBonaFideCurrentType
+    End Enum
+
+    Public Enum eIntBasedExDay
+        NewInterest
+    End Enum
+
+    Public Enum enmIntApplyOrProv
+        Applied
+        Provision
+    End Enum
+
+    Public Enum eGuaranteeType
+        DeferredPaymentGuarantee
+    End Enum
+
+    Public Enum ErrorHelps
+        FDDayBegin
+    End Enum
+
+    Public Enum RAVoucherEnum
+        rvAccountReceivable
+    End Enum
+
+    Public Enum eVaultReceiptPayment
+        Cash_Debit_Reversal
+    End Enum
+
+    Public Enum CashDepoScrollIndicator
+        None
+    End Enum
+
+    Public Enum OfflineLimitSanctionModeEnum
+        None
+    End Enum
+
+    Public Enum TrnFDRenewalModeEnum
+        None
+    End Enum
+
+    Public Enum trnalw
+        No
+        Credit
+    End Enum
+
+    Public Enum RemittanceTransTypeEnum
+        rmBankDraft
+    End Enum
 End Class
 
 ''' <summary>

@@ -174,7 +174,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                 .AcNo = dblAcno
                 ' The TDS entry is saved unauthorised and marked as coming from interest apply,
                 ' dated at CloseDate for both provision and transaction.
-                .Authorised = enmNotAuthorise
+                .Authorised = AuthorisationEnum.NotAuthorised
                 .BranchCode = bAccount.BranchCode
                 .CustNo = bAccount.CustomerNumber
                 ' The clear balance at closing is recorded as the deposit amount, and
@@ -193,11 +193,11 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                 .ProvisionDate = CloseDate
                 .TrnDate = CloseDate
                 .ReversalInd = enmDebitReversal
-                .TDSOperationsType = enmTDSApplyFromIntApply
+                .TDSOperationsType = TDSOperationsEnum.TDSApplyFromIntApply
                 .IsEntryFromIntApply = True
                 ' Returns the result of inserting the new TDS row; failures other than exceptions
                 ' come back as False.
-                If .InsertUpdateRecord(enmNewDataMode) Then
+                If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
 
                     Return True
                 Else

@@ -419,9 +419,9 @@ Partial Public Class bAccounts
 
             objChgCalc = New bChargeCalc
 
-            oFun = objChgCalc.GetFunctionType(pAcno, E_TrnChgCalType.Opening, pBranchId, ErrMsg, sWhere, PlAcno)
+            oFun = objChgCalc.GetFunctionType(pAcno, EnumCharges.ChargesEnum.chgAccountOpenCharges, pBranchId, ErrMsg, sWhere, PlAcno)
             If oFun = ChgCalFunction.ByFunction Then
-                FinalChgAmt = objChgCalc.TrnChgForFlat(pAcno, pBranchId, sWhere, E_TrnChgCalType.Opening, mWorkingDate, PlAcno)
+                FinalChgAmt = objChgCalc.TrnChgForFlat(pAcno, pBranchId, sWhere, EnumCharges.ChargesEnum.chgAccountOpenCharges, mWorkingDate, PlAcno)
             End If
 
 
@@ -434,7 +434,7 @@ Partial Public Class bAccounts
                     .Acno = pAcno
                     .BranchCode = pBranchId
                     .ChargesDate = mWorkingDate
-                    .ChargesNo = E_TrnChgCalType.Opening
+                    .ChargesNo = EnumCharges.ChargesEnum.chgAccountOpenCharges
                     .Amount = FinalChgAmt
                     ' The operator and the supervisor are both recorded as the current supervisor.
                     .OperatorID = Me.Supervisor

@@ -263,7 +263,7 @@ Partial Public Class bAccounts
                 ' Integer.
                 mIntNoOfInst = NPer(Val(pRate) / 1200, -Val(Me.objLoan.InstalmentAmount), Val(mDblPrincipal))
             Else
-                If Me.objLoan.InstallmentType = BaseOfInstallment.DIMINISHING Then
+                If Me.objLoan.InstallmentType = InstallmentTypeEnum.DIMINISHING Then
                     mDblPrincipal = System.Math.Abs(Me.AccountMaster.ClearBalance)
                 End If
                 ' Default instalment is the principal spread evenly over the instalments still to

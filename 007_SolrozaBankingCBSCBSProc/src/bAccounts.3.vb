@@ -383,7 +383,7 @@ Partial Public Class bAccounts
                         If ResumeAcOpening = True AndAlso gblnAlterInMiddle = False AndAlso mvarProcessOver = EnumProcessOver.ProcessOver_No Then
                             ' This skips the joint-holders screen when the account is not joint
                             ' but that screen is still current.
-                            If AccountMaster.Joint = JointAccount.Not_Joint_A_C And mvarJointProcess <> AccountOpeningProcess.Not_Done_Yet And mvarCurrentProcess = AccountOpeningProcess.prcJointholders Then
+                            If AccountMaster.Joint = YesNoEnum.No And mvarJointProcess <> AccountOpeningProcessEnum.Not_Done_Yet And mvarCurrentProcess = AccountOpeningProcessEnum.JointNames Then
                                 CurrentProcess = NextScreenToProcess
                                 GetNextScreenToProcess()
                             End If
@@ -465,7 +465,7 @@ TerminateScript:
     Public Function SaveDailyDepositEntry(ByVal iMode As EnumClass.AcAddEditEnum) As Boolean
 
         Try
-            intProcessToSave = AccountOpeningProcess.DailyDeposit
+            intProcessToSave = AccountOpeningProcessEnum.DailyDeposit
 
             If iMode = EnumClass.AcAddEditEnum.Add Then 'add
 
@@ -475,7 +475,7 @@ TerminateScript:
 
                 ' DailyDepositProcess is marked entered only while opening is in progress, so the
                 ' update below stores it.
-                If ProcessOver = EnumProcessOver.ProcessOver_No Then DailyDepositProcess = EnumDailyDeposit.DailyDeposit_Entered
+                If ProcessOver = EnumProcessOver.ProcessOver_No Then DailyDepositProcess = CShort(AccountProcessFlagEnum.Done)
 
                 ' A failed validation returns False with DepositMaster's message and skips both
                 ' saves and the screen advance.
@@ -492,7 +492,7 @@ TerminateScript:
             Else ' if mode is edit
 
                 AddEdit = (iMode)
-                If mvarProcessOver = EnumProcessOver.ProcessOver_No Then DailyDepositProcess = EnumDailyDeposit.DailyDeposit_Entered
+                If mvarProcessOver = EnumProcessOver.ProcessOver_No Then DailyDepositProcess = CShort(AccountProcessFlagEnum.Done)
                 SaveDailyDepositEntry = DepositMaster.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
 
             End If

@@ -126,7 +126,7 @@ Partial Public Class bAccounts
                     If mvarBaseType <> 11 And mvarBaseType <> 6 Then
                         iBatchID = GetCorrectionBatchID
                         AccountMaster.lngUserID = LastCorrectionOpr
-                        AccountMaster.ProcessModified = UserProcessType.GeneralDetails
+                        AccountMaster.ProcessModified = AccountOpeningProcessEnum.GeneralDetails
                         AccountMaster.AddEdit = AcAddEditEnum.Modify
                         iBatchID = GetCorrectionBatchID
                         AccountMaster.iCorrectionBatchID = iBatchID
@@ -399,7 +399,7 @@ NotEligibleForAOS:
                     AccountMaster.AddEdit = AcAddEditEnum.Modify
                     AccountMaster.lngUserID = LastCorrectionOpr
                     AccountMaster.iCorrectionBatchID = lngBatchID
-                    AccountMaster.ProcessModified = UserProcessType.SignatoriesMemo
+                    AccountMaster.ProcessModified = AccountOpeningProcessEnum.Signatures
                     AccountMaster.objHist = objHist
                 End If
             End If

@@ -371,7 +371,7 @@ Public Class bBranchDayEnd
     End Function
 
 
-    Public Function GetTotalNosDDBCInstrNotPrinted(ByVal pBranchID As Integer, ByVal pTrnDate As Object, ByVal pBranchSel As BankSelectionEnum, ByRef rtnlgDDNos As Integer, ByRef rtnlgBCNos As Integer) As Boolean
+    Public Function GetTotalNosDDBCInstrNotPrinted(ByVal pBranchID As Integer, ByVal pTrnDate As Object, ByVal pBranchSel As dTrnRemitDetails.BankSelectionEnum, ByRef rtnlgDDNos As Integer, ByRef rtnlgBCNos As Integer) As Boolean
         Try
             Dim dDraftBankerCheques As New dBranchDayEnd
             ' The counts come back through rtnlgDDNos and rtnlgBCNos. The Boolean result is never

@@ -369,7 +369,7 @@ Public Class bCallBackAccountHistory
                     Exit Function
                 Else
 
-                    If obj.BaseType <> AccountGroupEnum.LoanAccounts And obj.BaseType <> AccountGroupEnum.ODAC Then
+                    If obj.BaseType <> BaseTypeEnum.LoanAccounts And obj.BaseType <> BaseTypeEnum.eODAccount Then
                         IsValid = False
                         ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0122") & "|"
                         Exit Function

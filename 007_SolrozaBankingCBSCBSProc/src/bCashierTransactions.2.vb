@@ -62,7 +62,7 @@ Partial Public Class bCashierTransactions
                 ' TellerToTellerAckReq() is true. The outer And does not short-circuit, so
                 ' GetBankNature and TellerToTellerAckReq run on every load, whatever the
                 ' OptionId.
-                If (OptionId = 13 And CrDr = 1) And Not (getBankNature() <> SBBank AndAlso getBankNature() <> BranchBanking AndAlso getBankNature() <> CoOperativeBank AndAlso getBankNature() <> CBIBankGroup AndAlso TellerToTellerAckReq() = False) And OrgOptionId = 12 Then
+                If (OptionId = 13 And CrDr = 1) And Not (getBankNature() <> BankNature.SBBank AndAlso getBankNature() <> BankNature.BranchBanking AndAlso getBankNature() <> BankNature.CoOperativeBank AndAlso getBankNature() <> BankNature.CBIBankGroup AndAlso TellerToTellerAckReq() = False) And OrgOptionId = 12 Then
                     'These will be auto acknowledged upon wininit/wincloseDay, will be like a regular cashbook entry
                     ToCashierNo = 0
                 Else
@@ -140,7 +140,7 @@ Partial Public Class bCashierTransactions
                 ' was forced to 0 on load in this case, so the stored receiver is written from
                 ' TempToCashierNo. Writing ToCashierNo here would clear the column on every
                 ' save.
-                If (OptionId = 13 And CrDr = 1) And Not (getBankNature() <> SBBank AndAlso getBankNature() <> BranchBanking AndAlso getBankNature() <> CoOperativeBank AndAlso getBankNature() <> CBIBankGroup AndAlso TellerToTellerAckReq() = False) And OrgOptionId = 12 Then
+                If (OptionId = 13 And CrDr = 1) And Not (getBankNature() <> BankNature.SBBank AndAlso getBankNature() <> BankNature.BranchBanking AndAlso getBankNature() <> BankNature.CoOperativeBank AndAlso getBankNature() <> BankNature.CBIBankGroup AndAlso TellerToTellerAckReq() = False) And OrgOptionId = 12 Then
                     'These will be auto acknowledged upon wininit/wincloseDay, will be like a regular cashbook entry
                     .Rows(0)("ToCashierNo") = IIf(TempToCashierNo = 0, DBNull.Value, TempToCashierNo)
                 Else

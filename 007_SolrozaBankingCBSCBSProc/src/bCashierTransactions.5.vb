@@ -244,7 +244,7 @@ Partial Public Class bCashierTransactions
                 .TrnProcessType = TransProcessEnum.Operational
                 .Authorised = AuthorisationEnum.UnAuthorised
                 .DenominationFlag = DenominationFlagEnum.NotMatched
-                .SystemGenerated = SystemOption.UserEntered
+                .SystemGenerated = YesNoEnum.No
                 .OperatorID = pSpr
                 .Supervisor = pSpr
                 .EntryNode = pAuthoNode

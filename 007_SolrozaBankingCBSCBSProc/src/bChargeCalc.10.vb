@@ -329,7 +329,7 @@ Partial Public Class bChargeCalc
                 Else
                     .VoucherType = VoucherTypesEnum.JournalVoucher
                 End If
-                .VoucherTakenFrom = eModuleType.SystemProcess
+                .VoucherTakenFrom = TransProcessEnum.SystemProcess
                 .TrnDate = ApplyDate
                 .OperatorID = Supervisor
                 .EntryNode = NodeID

@@ -135,7 +135,7 @@ Partial Public Class bChargeCalc
                 ' becomes the total cash withdrawn in the range, not a count.
                 If IsDBNull(pChgBaseType) = True OrElse pChgBaseType = 0 Then
                     lNoOfCashWithdrawal = FindNoOfCashWithdrawals(pAcNo, pStartDt, pEndDt)
-                ElseIf pChgBaseType = GLConst.Enum_ChargeBaseType.CashWDTotAmount Then
+                ElseIf pChgBaseType = ChgCalBaseTypeEnum.CashWDTotAmount Then
                     lNoOfCashWithdrawal = FindTotalCashWithdrawals(pAcNo, pStartDt, pEndDt, False)
                 Else
                     lNoOfCashWithdrawal = pChgBaseType
@@ -143,7 +143,7 @@ Partial Public Class bChargeCalc
             End If
             ' For CashWDTotAmount the slab is chosen on that withdrawn total. Otherwise it is
             ' chosen on pAmt.
-            If Not IsDBNull(pChgBaseType) AndAlso pChgBaseType = GLConst.Enum_ChargeBaseType.CashWDTotAmount Then
+            If Not IsDBNull(pChgBaseType) AndAlso pChgBaseType = ChgCalBaseTypeEnum.CashWDTotAmount Then
                 lSlabNo = fFindSlabOnAmt(lNoOfCashWithdrawal, pEndDt, pRsSlab, True)
             Else
                 lSlabNo = fFindSlabOnAmt(pAmt, pEndDt, pRsSlab, True)

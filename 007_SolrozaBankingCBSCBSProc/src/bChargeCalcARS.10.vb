@@ -29,7 +29,7 @@ Partial Public Class bChargeCalcARS
                 ' Receivable-asset accounts get the receivable voucher type, which also keeps them
                 ' out of the transfer validation path below.
                 If lnBaseTypeAndRA = BaseTypeEnum.btReceivableAsset Then
-                    .VoucherType = RAEnums.RAVoucherEnum.rvAccountReceivable
+                    .VoucherType = RAVoucherEnum.rvAccountReceivable
                 Else
                     .VoucherType = VoucherTypesEnum.vtTransfer
                 End If

@@ -204,7 +204,7 @@ Partial Public Class bClearingTransactions : Inherits BusinessCommon
                 ' Every inserted entry is a debit. Instruments_Credit entries keep the status
                 ' the caller set, and all others start Active.
                 CrDr = CRDRENUM.DEBIT
-                If Not TrnType = ClearingTypeEnum.Instruments_Credit Then
+                If Not TrnType = ClearingTypesEnum.Instruments_Credit Then
                     Status = TransactionStatusEnum.Active
                 End If
                 ' Set again because GetRecord takes TrnDate ByRef and may refill the
@@ -281,7 +281,7 @@ Partial Public Class bClearingTransactions : Inherits BusinessCommon
             ' layer stored.
             FillProperties()
             If Not setToDelete Then
-                If Not TrnType = ClearingTypeEnum.Instruments_Credit Then
+                If Not TrnType = ClearingTypesEnum.Instruments_Credit Then
                     If Not blnPass And Not blnReject Then
                         ' Multiple-credit items are posted only for a new or changed entry
                         ' with status 0. Deletions, Instruments_Credit, and pass or reject

@@ -65,7 +65,7 @@ Partial Public Class bClearingTransactions
                     .AuthorisationNode = Me.EntryNode
                     .AuthorisationTime = Now
                     .ValueDate = Me.ValueDate
-                    .DenominationFlag = wfdcNotTaken
+                    .DenominationFlag = DenominationFlagEnum.eWithoutDenomination
                     .TrnProcessType = Enums.EnumClass.TransProcessEnum.ClgNonCBS
                     If Not .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert) Then
                         DailyInsForPartyDrChgAmt_Return = False
@@ -166,7 +166,7 @@ Partial Public Class bClearingTransactions
                 .AuthorisationNode = Me.EntryNode
                 .AuthorisationTime = Now
                 .SystemGenerated = 1
-                .DenominationFlag = wfdcNotTaken
+                .DenominationFlag = DenominationFlagEnum.eWithoutDenomination
                 .TrnProcessType = Enums.EnumClass.TransProcessEnum.ClgNonCBS
                 .ClearingDetails.Acno = Me.Acno
                 .ClearingDetails.BranchCode = Me.BranchCode
@@ -215,7 +215,7 @@ Partial Public Class bClearingTransactions
             .AuthorisationTime = Now
             .ScrollID = dblTrfBatchNo
             .SystemGenerated = 1
-            .DenominationFlag = wfdcNotTaken
+            .DenominationFlag = DenominationFlagEnum.eWithoutDenomination
             .TrnProcessType = Enums.EnumClass.TransProcessEnum.ClgNonCBS
             If Not .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert) Then
                 DailyInsForPLCrTotalChgAmt_Return = False

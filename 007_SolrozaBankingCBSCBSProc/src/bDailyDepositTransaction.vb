@@ -2013,7 +2013,7 @@ Public Class bDailyDepositTransaction
 										End If
 									End If
 									If sglCommSecTDS > 0 And dblTDSAcno > 0 Then
-										If lDayAgent.TDSApplicable = enmYes Then
+										If lDayAgent.TDSApplicable = YesNoEnum.Yes Then
 											' Example: a whole commission of 1,000 at a TDS margin
 											' of 5 gives 50. It is posted against the agent's
 											' account and then to the TDS payable account. The
@@ -2711,7 +2711,7 @@ Public Class bDailyDepositTransaction
 										End If
 									End If
 									If sglCommSecTDS > 0 And dblTDSAcno > 0 Then
-										If lDayAgent.TDSApplicable = enmYes Then
+										If lDayAgent.TDSApplicable = YesNoEnum.Yes Then
 											curDrTotal = (curDrTotal * sglCommSecTDS) / 100
 											curDrTotal = AmountRoundOff(curDrTotal, 1, False)
 											PostTDSVouchers(lDayAgent.AccountCode, pBranchCode, pWorkingDate, curDrTotal, sglCommSecTDS, TransactionNatureEnum.AgentCredit, pSpr)

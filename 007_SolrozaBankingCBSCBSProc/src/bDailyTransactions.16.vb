@@ -61,8 +61,8 @@ Partial Public Class bDailyTransactions
 				End If
 
 				If pIsFDRenewal = True Then
-					If Accounts.AccountType.RenewFDReceiptPrint = PrintSetup.Print_Yes Then
-						.FDRprinted = PrintQStatus.NotPrinted
+					If Accounts.AccountType.RenewFDReceiptPrint = YesNoEnum.Yes Then
+						.FDRprinted = PrintInstrumentEnum.NotPrinted
 					End If
 				End If
 
@@ -285,9 +285,9 @@ Partial Public Class bDailyTransactions
 			If objTrans Is Nothing Then objTrans = New dDailytransactions
 			' Cheque lost, cancelled or found entries and voucher types 1011 and 1012 return True
 			' before any balance update.
-			If mvarTrnType = ChequeBookStatus.Lost _
-			Or mvarTrnType = ChequeBookStatus.Cancelled _
-			Or mvarTrnType = ChequeBookStatus.Found _
+			If mvarTrnType = ChequeBookStatusEnum.ChequeLost _
+			Or mvarTrnType = ChequeBookStatusEnum.Cancelled _
+			Or mvarTrnType = ChequeBookStatusEnum.Found _
 			Or mvarVoucherType = 1011 Or mvarVoucherType = 1012 Then
 				''for stop payment / depmain.fnSetStatus 
 				Return True
@@ -546,7 +546,7 @@ Partial Public Class bDailyTransactions
 
 				' Cheque details for an already authorised, status 0 Modify entry are updated
 				' here, because the authorise branch above does not run for it.
-				If (TrnProcessType = TransProcessEnum.Modify) And (PostOffLine = False) AndAlso (Authorised = Authorisation.Authorised) _
+				If (TrnProcessType = TransProcessEnum.Modify) And (PostOffLine = False) AndAlso (Authorised = AuthorisationEnum.Authorised) _
 				And (Status = 0) Then
 					UpdateChequeDetails(UpdateMode)
 				End If

@@ -493,7 +493,7 @@ GoExit:
             ' A token is accepted only when it exists and its status is not NotClosed. Any other
             ' status passes.
             If myToken.GetRecord(iBranchId, (strTokenID)) = True Then
-                If myToken.Status = TokenStatus.NotClosed Then
+                If myToken.Status = TokenStatusEnum.NotClosed Then
                     ' A message is written only when the caller supplies strMsg. When it is
                     ' omitted, the result is just the Boolean.
                     If Not IsNothing(strMsg) Then

@@ -98,9 +98,9 @@ Partial Public Class bDailyTransactions
             ' Clearing vouchers mark the cheque in the loose cheque book. Every other voucher type
             ' marks it in the issued cheque book.
             If Not VoucherType = EnumClass.VoucherTypesEnum.eclearing Then
-                IsSuccess = ochqBook.ChequeStatusMarking(EChequeStatus.eDeleted, AcNo, ChequeNumber, ChequeAlpha)
+                IsSuccess = ochqBook.ChequeStatusMarking(ChequeStatusEnum.Deleted, AcNo, ChequeNumber, ChequeAlpha)
             Else
-                IsSuccess = oLcb.ChequeStatusMarking(EChequeStatus.eDeleted, AcNo, ChequeNumber, ChequeAlpha)
+                IsSuccess = oLcb.ChequeStatusMarking(ChequeStatusEnum.Deleted, AcNo, ChequeNumber, ChequeAlpha)
             End If
             ' The cheque-paid record is deleted for every voucher type, after the status marking.
             IsSuccess = ochqpaid.DeleteChequePaidRecord(AcNo, ChequeNumber, TrnDate, ChequeAlpha)

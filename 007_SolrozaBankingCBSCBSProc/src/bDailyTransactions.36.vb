@@ -57,7 +57,7 @@ Partial Public Class bDailyTransactions
                             lAccs = New bAccounts
                             If lAccs.GetRecord(pTellerGLAcno, Nothing, 0, 0, True, True) Then
                                 'If Credit Then checking available for clear balance for teller
-                                If mvarCrDr = Enums.EnumClass.TransactionNatureEnum.enClCredit OrElse (oBankPara.TellerLimitmaintenance = BooleanDataVal.One AndAlso Me.mvarCrDr = Enums.EnumClass.TransactionNatureEnum.enClDebit) Then
+                                If mvarCrDr = Enums.EnumClass.TransactionNatureEnum.enClCredit OrElse (oBankPara.TellerLimitmaintenance = YesNoEnum.Yes AndAlso Me.mvarCrDr = Enums.EnumClass.TransactionNatureEnum.enClDebit) Then
                                     'If GLPL the use of GLPL of BaseType
                                     If lAccs.BaseType = BaseTypes.GLPL Then
                                         ' Reached for every credit, but for debits only when
@@ -66,7 +66,7 @@ Partial Public Class bDailyTransactions
                                     Else
                                         pTellerCURRBAL = lAccs.AccountMaster.ClearBalance
                                     End If
-                                    If oBankPara.TellerLimitmaintenance = BooleanDataVal.One Then
+                                    If oBankPara.TellerLimitmaintenance = YesNoEnum.Yes Then
                                         oTellerLimit = New bTellerCashLimit
                                         If oTellerLimit.GetRecord(mvarOperator, Nothing) Then
                                             ' Credits lower the teller's cash and debits raise it,

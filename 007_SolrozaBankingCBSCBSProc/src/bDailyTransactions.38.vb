@@ -196,10 +196,10 @@ Partial Public Class bDailyTransactions
 
             With myAccount
                 If mvarCrDr > Enums.EnumClass.TransactionNatureEnum.eFlg_BR Then
-                    If .BaseType = enmAccounts.liabilities Or _
-                            .BaseType = enmAccounts.income Or _
-                            .BaseType = enmAccounts.assets Or _
-                            .BaseType = enmAccounts.Expense Then
+                    If .BaseType = BalanceSheetEnum.Liability Or _
+                            .BaseType = BalanceSheetEnum.Income Or _
+                            .BaseType = BalanceSheetEnum.Asset Or _
+                            .BaseType = BalanceSheetEnum.Expenditure Then
                         ' A balance shortfall marks the result False but does not exit, so the
                         ' inter-branch check below can still add its own errors.
                         If Not IsValidForBalanceShort() Then
@@ -212,7 +212,7 @@ Partial Public Class bDailyTransactions
             ' Asset accounts skip the inter-branch check. Any other account whose branch, taken
             ' from the account number, differs from the transaction branch needs inter-branch GL
             ' accounts for this currency.
-            If myAccount.BaseType <> enmAccounts.assets Then
+            If myAccount.BaseType <> BalanceSheetEnum.Asset Then
                 If (gBranchCode(mvarAcNo) <> mvarBranchCode) Then
                     If Not CheckInterBrAcExists(mvarCurrencyCode, mvarBranchCode, CInt(gBranchCode(mvarAcNo))) Then
                         isValidForForex = False
@@ -726,7 +726,7 @@ Partial Public Class bDailyTransactions
             End If
 
             'Allow loan amort.schedule in FC account
-            If (GetBankNature() = BankNature.BNTye.FC AndAlso (mvarTrnType = TransactionType.TransactionLoanScheduleChequeDeposit Or mvarTrnType = TransactionType.LoanRecoveryThroughTransfer)) Then
+            If (GetBankNature() = BankNatureEnum.FC AndAlso (mvarTrnType = TransactionType.TransactionLoanScheduleChequeDeposit Or mvarTrnType = TransactionType.LoanRecoveryThroughTransfer)) Then
 
                 flg = True
                 pReason = 0
@@ -774,7 +774,7 @@ Partial Public Class bDailyTransactions
 
                     ' Debits in an FC bank take the total limit from the limit account table. All
                     ' other cases use the drawing power.
-                    If Me.CrDr = TransactionNatureEnum.TransactionNatureDebit AndAlso GetBankNature() = BankNature.BNTye.FC Then
+                    If Me.CrDr = TransactionNatureEnum.TransactionNatureDebit AndAlso GetBankNature() = BankNatureEnum.FC Then
 
 
                         ACTotalLimit = New dLimitAccount().getAcTotalLimit(mvarAcNo, mvarTrnDate, False)

@@ -70,7 +70,7 @@ Partial Public Class bDailyTransactions
 
             ' A voucher from passing is always taken in the account currency, so no conversion
             ' follows for it.
-            If mvarVoucherTakenFrom = VouchersPerTaken.vchPassing Then
+            If mvarVoucherTakenFrom = ModuleTypesEnum.vchPassing Then
                 mvarCurrencyCode = sacTypeCurrency
             Else
                 If mvarCurrencyCode = "" Then

@@ -20,7 +20,7 @@ Partial Public Class bDailyTransactions
             Dim iOfflineBranchLimit As Decimal
             Dim PendOfflineTrnTotal As Decimal
 
-            Dim iHostID As HostEnum
+            Dim iHostID As dCommon.HostEnum
             ' The four ByRef values are filled only when the account's branch is offline.
             ' Otherwise retValue is False and the block below is skipped.
             retValue = IsBranchOffLine(PendOfflineTrnTotal, iOfflineLimit, iOfflineBranchLimit, iHostID)
@@ -39,7 +39,7 @@ Partial Public Class bDailyTransactions
                 WarningMessages = WarningMessages & String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0070"), VB6.Format(iOfflineLimit, "##########0.00")) & "|"
                 WarningMessages = WarningMessages & String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0071"), VB6.Format(PendOfflineTrnTotal, "##########0.00")) & "|"
 
-                If iHostID = HostEnum.Other_CBS Then
+                If iHostID = dCommon.HostEnum.eHostBranch Then
                     iAvailBal = iAcBal + PendOfflineTrnTotal
                     ' Other_CBS example: balance 10000, pending 0, bank limit 2000, branch limit
                     ' 5000 gives 8000. A balance of 6000 is capped to 5000, and 4000 stays 4000.
@@ -48,7 +48,7 @@ Partial Public Class bDailyTransactions
                     ElseIf iAvailBal > iOfflineBranchLimit Then
                         iAvailBal = iOfflineBranchLimit
                     End If
-                ElseIf iHostID = HostEnum.CBS Then
+                ElseIf iHostID = dCommon.HostEnum.eHostBank Then
                     iAvailBal = iAcBal - iOfflineBranchLimit + PendOfflineTrnTotal
                     If iOfflineLimit + PendOfflineTrnTotal < iAvailBal Then iAvailBal = iOfflineLimit + PendOfflineTrnTotal
                 End If
@@ -80,7 +80,7 @@ Partial Public Class bDailyTransactions
         Return retValue
     End Function
 
-    Public Function IsBranchOffLine(ByRef PendingOffLineAmount As Decimal, ByRef OffLineBankLimit As Decimal, ByRef OffLineBranchLimit As Decimal, ByRef HostID As HostEnum) As Boolean
+    Public Function IsBranchOffLine(ByRef PendingOffLineAmount As Decimal, ByRef OffLineBankLimit As Decimal, ByRef OffLineBranchLimit As Decimal, ByRef HostID As dCommon.HostEnum) As Boolean
         Const ProcName As String = "IsBranchOffLine"
         'EntryPoint
         Dim retValue As Boolean
@@ -117,7 +117,7 @@ Partial Public Class bDailyTransactions
             ' HostID is Other_CBS when the posting branch is the account's own branch, and CBS
             ' when posting from another branch. The limit arithmetic above depends on this
             ' mapping.
-            If gBranchCode(mvarAcNo) <> mvarBranchCode Then HostID = HostEnum.CBS Else HostID = HostEnum.Other_CBS
+            If gBranchCode(mvarAcNo) <> mvarBranchCode Then HostID = dCommon.HostEnum.eHostBank Else HostID = dCommon.HostEnum.eHostBranch
             retValue = True
             'ExitPoint
 

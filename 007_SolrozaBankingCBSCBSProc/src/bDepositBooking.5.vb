@@ -130,7 +130,7 @@ Partial Public Class bDepositBooking
 
                         Else
 
-                            If .InsertUpdateRecord(InsertAction) Then
+                            If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                 mTotRefAmount += mRows(mIndex)("InstructionAmount")
 
                                 ' The first entry that posts fixes the scroll and batch number,
@@ -202,7 +202,7 @@ Partial Public Class bDepositBooking
                                 mRow("RefAcStatus") = "1"
                                 mRow("RefAcRemarks") = Left(.ErrorStr, 1000)
                             Else
-                                If (.InsertUpdateRecord(InsertAction)) Then
+                                If (.InsertUpdateRecord(DataUpdateEnum.Insert)) Then
                                     mTotRefAmount += mRows(mIndex2)("RefInstructionAmount")
 
                                     If mScrollId = 0 Then
@@ -264,7 +264,7 @@ Partial Public Class bDepositBooking
                         If Not .IsValid Then
                             Me.ErrorStr &= " Payment Instuction Clearing Auto " & mRRow("RefAuto") & ":" & .ErrorStr
                         Else
-                            If .InsertUpdateRecord(InsertAction) Then
+                            If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                 mTotRefAmount += mRefPayableSal
                                 If mScrollId = 0 Then
                                     mScrollId = mTrn.ScrollID
@@ -307,7 +307,7 @@ Partial Public Class bDepositBooking
                     If Not .IsValid Then
                         Me.ErrorStr &= " Payment Instuction Clearing Auto " & mRRow("RefAuto") & ":" & .ErrorStr
                     Else
-                        If .InsertUpdateRecord(InsertAction) Then
+                        If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                             If mScrollId = 0 Then
                                 mScrollId = mTrn.ScrollID
                                 mBatchNumber = mTrn.TDBatchNumber
@@ -421,7 +421,7 @@ Partial Public Class bDepositBooking
                 ' For accounts whose debit interest indicator is CreditBalance or AlternateDrCr,
                 ' outside credit societies, the whole payment goes to principal, e.g. 5000 paid
                 ' splits as 0, 0, 0, 5000.
-                If pobjAccounts.AccountMaster.InterestIndDr = InterestIndType.CreditBalance Or pobjAccounts.AccountMaster.InterestIndDr = InterestIndType.AlternateDrCr Then
+                If pobjAccounts.AccountMaster.InterestIndDr = InterestIndEnum.CreditBalance Or pobjAccounts.AccountMaster.InterestIndDr = InterestIndEnum.AlternateDrCr Then
                     If GetBankNature() <> BankNature.CreditSociety Then
                         vsCharges3 = 0
                         vsInterest3 = 0

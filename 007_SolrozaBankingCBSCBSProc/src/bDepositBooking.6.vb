@@ -176,7 +176,7 @@ Partial Public Class bDepositBooking
                 ' Interest to date is calculated only if money remains after the earlier heads.
                 ' For loans it also needs IntOnEMIBasis to be 0, or IntOnEMIBasis to be 1 with an
                 ' EMI installment type.
-                If pObjAccount.AccountType.ApplyIntAtTran = 1 And decVoucherAmt > 0 And (pObjAccount.AccountType.IntOnEMIBasis = 0 Or (pObjAccount.AccountType.IntOnEMIBasis = 1 And pObjAccount.LoanDetails.InstallmentType = eInstallmentType.ID_EMI_INSTALLMENT)) Then
+                If pObjAccount.AccountType.ApplyIntAtTran = 1 And decVoucherAmt > 0 And (pObjAccount.AccountType.IntOnEMIBasis = 0 Or (pObjAccount.AccountType.IntOnEMIBasis = 1 And pObjAccount.LoanDetails.InstallmentType = InstallmentTypeEnum.EqualInstallment)) Then
                     pObjAccount.ApplyDebitInterestTillDate(pObjAccount.AcNo, pObjAccount.BaseType, pWorkingDate, decCurInt, decExtraCurInt, 0, 0, False)
                     ' Both interest heads are calculated in the same call, so the extra current
                     ' interest is always covered before the current interest.

@@ -94,7 +94,7 @@ Partial Public Class bDepositMaster
                                     Select Case mvarIntRateForPremature
                                         Case 0, 2
                                             'If Premature Then Deposit Rate As On Deposit Date
-                                            If Me.Status = EnumDepositMaster.StatusType.Renewed And IsDate(Me.RenewalDate) Then
+                                            If Me.Status = AccountStatusEnum.RenewedAccount And IsDate(Me.RenewalDate) Then
                                                 'case when Renewed and Withdrawn after min Prdperiod
                                                 If DateDiff(DateInterval.Day, Me.DepositDate, Me.RenewalDate) > lngMonths Then
                                                     ' The renewal date is used only when the day count

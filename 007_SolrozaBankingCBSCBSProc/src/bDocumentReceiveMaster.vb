@@ -498,12 +498,12 @@ Public Class bDocumentReceiveMaster
                     SecurityNatureDesc = objLimitAccount.SecurityNatureDesc
                 End If
 
-                If objLimitAccount.Status = Enums.FlagEnum.RecordDeleted Then
+                If objLimitAccount.Status = EnumClass.GetRecordConditionEnum.RecordDeleted Then
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0598") & "|"
                     Return False
                 End If
 
-                If objLimitAccount.Authorised <> Enums.FlagEnum.Unauthorised Then
+                If objLimitAccount.Authorised <> EnumClass.AuthorisationEnum.UnAuthorised Then
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0599") & "|"
                     Return False
                 End If

@@ -1259,7 +1259,7 @@ ExitProc:
 
                 ' Appending "" before Val turns a null column into 0. For example, a null
                 ' IsReversed gives "" and then 0, while "1" gives 1.
-                If Val(rsDB.Rows(0)("IsReversed") & "") = Enums.EnumTrueFalse.EnumTrue Then
+                If Val(rsDB.Rows(0)("IsReversed") & "") = EnumClass.YesNoEnum.Yes Then
                     If Val(rsDB.Rows(0)("TrnIndicator") & "") = Enums.EnumClass.RemitTransOperationType.RE_b_TT_L Then
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0630")
                         fIsBCReversable = False
@@ -1273,7 +1273,7 @@ ExitProc:
                 End If
                 ' An unauthorised record gives a message only when it is a lost or stop-payment
                 ' issue. Other indicators pass this check.
-                If Val(rsDB.Rows(0)("IsLostDDAuthorised") & "") = Enums.EnumTrueFalse.EnumTrue Then
+                If Val(rsDB.Rows(0)("IsLostDDAuthorised") & "") = EnumClass.YesNoEnum.Yes Then
                     If Val(rsDB.Rows(0)("BranchCode") & "") = pBranchId Then
                     Else
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0628")
@@ -1624,8 +1624,8 @@ ExitProc:
                     .OperatorID = Operator_Renamed
                     .EntryTime = TimeOfDay
                     .AuthorisationTime = Now
-                    .Authorised = Enums.EnumTrueFalse.EnumTrue
-                    .SystemGenerated = Enums.EnumTrueFalse.EnumTrue
+                    .Authorised = EnumClass.YesNoEnum.Yes
+                    .SystemGenerated = EnumClass.YesNoEnum.Yes
                     .DenominationFlag = vcYesFlag
                     .TrnProcessType = Enums.EnumClass.TransProcessEnum.tpAutoCharges
                     .ServiceTaxVoucherInfo = ServiceTaxVoucherInfo
@@ -1663,8 +1663,8 @@ ExitProc:
                             .OperatorID = Operator_Renamed
                             .EntryTime = TimeOfDay
                             .AuthorisationTime = Now
-                            .Authorised = Enums.EnumTrueFalse.EnumTrue
-                            .SystemGenerated = Enums.EnumTrueFalse.EnumTrue
+                            .Authorised = EnumClass.YesNoEnum.Yes
+                            .SystemGenerated = EnumClass.YesNoEnum.Yes
                             .DenominationFlag = vcYesFlag
                             .TrnProcessType = Enums.EnumClass.TransProcessEnum.tpAutoCharges
                             ' The tax voucher details go only on the credit leg, so they are not

@@ -68,9 +68,9 @@ Partial Public Class bFDInterest
                 'incase of tds entry deposit number is 0 for TDS payable account
                 If pIsTDSEntry = 1 And Not (gBaseType(pAcNo) = eAccountType.eLoans) Then
                     .dlyDepositNumber = 0
-                    .dlyTrnType = TrnType.RefTDS
+                    .dlyTrnType = DailyTrnTypeEnum.RefTDS
                 ElseIf IncomeAcNo <> RecoverCustA Then
-                    .dlyTrnType = TrnType.RefInterestPaid
+                    .dlyTrnType = DailyTrnTypeEnum.RefInterestPaid
                 Else
                     .dlyTrnType = 21
                 End If
@@ -162,7 +162,7 @@ Partial Public Class bFDInterest
                             .dlyCrDr = TransactionNatureEnum.Debit
                             .dlyDepositNumber = 0
                             .dlyParticulars = " Tax Payable - by party " & objDeposit.Acno & "/" & CStr(objDeposit.DepositNumber)
-                            .dlyTrnType = TrnType.DebitTransfer
+                            .dlyTrnType = DailyTrnTypeEnum.DebitTransfer
                             .dlyAcno = IncomeAcNo
                             .Acno = IncomeAcNo
                             .dlyScrollID = vlngDailyScrollId
@@ -200,7 +200,7 @@ Partial Public Class bFDInterest
                             Dim pAcNoECS As Double
                             pAcNoECS = objCur.ECSDepositGLAc
                             If .Accounts.GetRecord(pAcNoECS, Nothing, 0, 0, True, True) Then
-                                If .Accounts.Status <> eAccountStatus.eClosedAccountStatus Then
+                                If .Accounts.Status <> AccountStatusEnum.Closed Then
 
                                     ' Through ECS the whole net amount plus pCurAmtOverInt goes to
                                     ' the ECS deposit GL account of the INR currency record. It is
@@ -209,7 +209,7 @@ Partial Public Class bFDInterest
                                     mDistAmt = pCurAmt
                                     .CrDr = TransactionNatureEnum.Credit
                                     .AcNo = pAcNoECS
-                                    .TrnType = TrnType.CreditWithInDebitAc
+                                    .TrnType = DailyTrnTypeEnum.CreditWithInDebitAc
                                     .TrnDate = WorkingDate
                                     .Amount = mDistAmt
                                     .VoucherType = VoucherTypesEnum.Voucher
@@ -321,7 +321,7 @@ Partial Public Class bFDInterest
                             If Not mAccounts.GetAcDetailsForFDInt(vACNos(I), CustA_Nature, CustABase_Type, vstrTranMode, BaseType, mAccountTitle) Then
                                 Continue For
                             End If
-                            If CustABase_Type = eActiveStatus.eClosedStatus Then Continue For
+                            If CustABase_Type = AccountStatusEnum.Closed Then Continue For
                             If CustA_Nature = eAccountType.eLoans AndAlso vstrTranMode = 9 Then
                                 Continue For
                             End If
@@ -335,7 +335,7 @@ Partial Public Class bFDInterest
                                     .dlyCrDr = TransactionNatureEnum.Debit
                                     .dlyAcno = mForRemitChargeAc
                                     .Acno = mForRemitChargeAc
-                                    .dlyTrnType = TrnType.CreditWithInDebitAc
+                                    .dlyTrnType = DailyTrnTypeEnum.CreditWithInDebitAc
                                     .dlyTrnDate = WorkingDate
                                     .Amount = Math.Abs(pCurAmt)
                                     .dlyTrnAmount = Math.Abs(pCurAmt)
@@ -414,7 +414,7 @@ Partial Public Class bFDInterest
                             If vIsRemitRtnNode Then
                                 .CrDr = TransactionNatureEnum.Credit
                                 .AcNo = vACNos(I)
-                                .TrnType = TrnType.CreditWithInDebitAc
+                                .TrnType = DailyTrnTypeEnum.CreditWithInDebitAc
                                 .TrnDate = WorkingDate
                                 .Amount = mDistAmt
                                 .VoucherType = VoucherTypesEnum.Voucher
@@ -451,7 +451,7 @@ Partial Public Class bFDInterest
                                     .dlyCrDr = TransactionNatureEnum.Credit
                                     .dlyAcno = vACNos(I)
                                     .Acno = vACNos(I)
-                                    .dlyTrnType = TrnType.CreditWithInDebitAc
+                                    .dlyTrnType = DailyTrnTypeEnum.CreditWithInDebitAc
                                     .dlyTrnDate = WorkingDate
                                     .Amount = mDistAmt
                                     .dlyTrnAmount = mDistAmt
@@ -538,7 +538,7 @@ Partial Public Class bFDInterest
                                 .dlyTrnAmount = mTotalCompoundAmt
                                 .dlyCrDr = TransactionNatureEnum.Debit
                                 .dlyParticulars = mCustomerDetailsLUT & "- Interest distributed into" & mCustomerDetailsLUT
-                                .dlyTrnType = TrnType.RefInterestPaid
+                                .dlyTrnType = DailyTrnTypeEnum.RefInterestPaid
                                 .dlyTrnProcessType = TransProcessEnum.OnlineProcess
                                 .dlyEntryNode = mvarNodeid
                                 .dlyAuthoNode = mvarNodeid

@@ -249,7 +249,7 @@ NextIn:
             ' The insert lists no columns, so the value order must match the column order of
             ' IntNotApplyRec. The date arguments must convert with CDate.
             lstrQry = "insert into IntNotApplyRec" & " values('" & objLoanDetails.GetDateStringForSQL(CDate(pIntApplDAte), False) & "'," & pAcno & "," & pDepNo & "," & pAmount & "," & pRate & "," & pReason & ",'" & lstrReason.Trim & "','" & objLoanDetails.GetDateStringForSQL(CDate(pIntFromDate), False) & "','" & objLoanDetails.GetDateStringForSQL(CDate(pIntToDate), False) & "'," & pIntAmt & ") "
-            objLoanDetails.executeQueryNew(lstrQry, True, iCBSEnums.ErrorHelps.FDDayBegin)
+            objLoanDetails.executeQueryNew(lstrQry, True, EnumClass.ErrorHelps.FDDayBegin)
 
         Catch ex As Exception
             ' The error is not rethrown, so a failed insert does not stop the caller.

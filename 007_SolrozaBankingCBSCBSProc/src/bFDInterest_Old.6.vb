@@ -158,7 +158,7 @@ Partial Public Class bFDInterest_Old
                 If pIsTDSEntry = 1 Then
                     ' For a tax entry, a CBS bank with a non-deposit account gets no payable-side
                     ' entry. Otherwise a separate payable account is debited with the tax.
-                    If GetBankNature() = BankingType.CBS And Me.gBaseType(pAcNo) <> AccountBaseEnum.Deposits Then
+                    If GetBankNature() = BankNatureEnum.CBS And Me.gBaseType(pAcNo) <> AccountBaseEnum.Deposits Then
 
                     Else
                         If mIntPayableAc <> mDepositGLAc Then

@@ -801,7 +801,7 @@ Public Class bFDProvision
 
                 'IntPayable will be Debited 
                 .CrDr = TransactionNatureEnum.Provision
-                .TrnType = TransactionsTypes.IntAppl
+                .TrnType = TransactionsTypeEnum.IntAppl
                 .AcNo = BOXFDIntExpGLAcno
                 .TrnDate = WorkingDate
                 .Amount = pProvAmt
@@ -821,8 +821,8 @@ Public Class bFDProvision
             With oBankObj
                 'Crdr 3 is internal  complementry contra entry.
 
-                .CrDr = PostingNature.Supplementary
-                .TrnType = TransactionsTypes.IntAppl
+                .CrDr = TransactionNatureEnum.Supplementary
+                .TrnType = TransactionsTypeEnum.IntAppl
                 .AcNo = GLPerAcno
                 .TrnDate = WorkingDate
                 .Amount = pProvAmt
@@ -865,8 +865,8 @@ Public Class bFDProvision
             'daily trans entry
             If pCurAmt > 0 Then
                 With oBankObj
-                    .CrDr = If(pCurAmt > 0, PostingNature.Supplementary, PostingNature.Contra)
-                    .TrnType = TransactionsTypes.IntAppl
+                    .CrDr = If(pCurAmt > 0, TransactionNatureEnum.Supplementary, TransactionNatureEnum.Contra)
+                    .TrnType = TransactionsTypeEnum.IntAppl
                     .AcNo = pdblAcNo
                     .TrnDate = WorkingDate
                     .Amount = pCurAmt
@@ -885,8 +885,8 @@ Public Class bFDProvision
             End If
             If pCurTaxAmt > 0 Then
                 With oBankObj
-                    .CrDr = PostingNature.Contra
-                    .TrnType = TransactionsTypes.DividendPaid
+                    .CrDr = TransactionNatureEnum.Contra
+                    .TrnType = TransactionsTypeEnum.DividendPaid
                     .AcNo = pdblAcNo
                     .TrnDate = WorkingDate
                     .Amount = pCurTaxAmt
@@ -935,8 +935,8 @@ Public Class bFDProvision
                     'Crdr 6 is internal  complementry contra entry.
 
                     'IntPayable will be Debited 
-                    .CrDr = PostingNature.Contra
-                    .TrnType = TransactionsTypes.IntAppl
+                    .CrDr = TransactionNatureEnum.Contra
+                    .TrnType = TransactionsTypeEnum.IntAppl
                     .AcNo = objAcType.InterestPaidAccount
                     .TrnDate = WorkingDate
                     .Amount = pCurPaidAmt
@@ -959,7 +959,7 @@ Public Class bFDProvision
                 With oBankObj
                     'Crdr 3 is internal  complementry contra entry.
 
-                    .CrDr = PostingNature.Supplementary
+                    .CrDr = TransactionNatureEnum.Supplementary
                     .AcNo = objAcType.TDSPayableGLAccount
                     .TrnDate = IntDate
                     .Amount = pCurTaxAmt

@@ -12,7 +12,7 @@ Public Class bFileUploadValidationControl
     ''' methods. pResutCode is passed by reference, so after the call it holds whatever the data
     ''' layer set.
     ''' </summary>
-    Public Function ValidateUploadFile(ByVal pProcessType As EnumClass.ProcessType, ByVal pPostedFile As Byte(), ByVal pPassingLevel As Integer, ByVal pUserId As Integer, ByVal pIpAddress As String, ByVal pAppServerName As String, ByRef pResutCode As EnumClass.FileControlResultCode, ByVal pRefNo As String, ByVal pFileName As String, ByVal pViewerPath As String) As Boolean
+    Public Function ValidateUploadFile(ByVal pProcessType As UploadProcessType, ByVal pPostedFile As Byte(), ByVal pPassingLevel As Integer, ByVal pUserId As Integer, ByVal pIpAddress As String, ByVal pAppServerName As String, ByRef pResutCode As EnumClass.FileControlResultCode, ByVal pRefNo As String, ByVal pFileName As String, ByVal pViewerPath As String) As Boolean
         Dim ldata As dFileUploadValidationControl
         Try
             ldata = New dFileUploadValidationControl

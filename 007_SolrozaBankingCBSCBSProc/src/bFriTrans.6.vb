@@ -580,15 +580,15 @@ Cont:
                         .EntryNode = NodeID
                         .EntryTime = Now
                         .OperatorID = UserId
-                        .Authorised = ACTIVESTATUS
+                        .Authorised = AuthorisationEnum.Authorised
                         .AuthorisationNode = NodeID
                         .AuthorisationTime = Now
                         .Supervisor = UserId
-                        .SystemGenerated = YES
+                        .SystemGenerated = YesNoEnum.Yes
                         .VoucherTakenFrom = EnumModuleIDS.m_DayEndSweepmgmnt
                         .VoucherType = EnumVoucherTypes.Cash
                         .TrnProcessType = EnumTransProcess.Cheque
-                        .InsertUpdateRecord(INSERTRECORD)
+                        .InsertUpdateRecord(DataUpdateEnum.Insert)
                         ' The insert fills in ScrollID and TDBatchNumber. Reading them back lets
                         ' the credit leg below go in under the same numbers as this debit.
                         FritransBatch = .ScrollID
@@ -619,15 +619,15 @@ Cont:
                         .EntryNode = NodeID
                         .EntryTime = Now
                         .OperatorID = UserId
-                        .Authorised = ACTIVESTATUS
+                        .Authorised = AuthorisationEnum.Authorised
                         .AuthorisationNode = NodeID
                         .AuthorisationTime = Now
                         .Supervisor = UserId
-                        .SystemGenerated = YES
+                        .SystemGenerated = YesNoEnum.Yes
                         .VoucherTakenFrom = EnumModuleIDS.m_DayEndSweepmgmnt
                         .VoucherType = EnumVoucherTypes.Cash
                         .TrnProcessType = EnumTransProcess.Cheque
-                        .InsertUpdateRecord(INSERTRECORD)
+                        .InsertUpdateRecord(DataUpdateEnum.Insert)
 
                     End With
                     dtInsert = udtSweepInRec.NewRow

@@ -454,7 +454,7 @@ Public Class bFundsSweeping
                     Supervisor = lgSpr
                     ' Rejection changes Status and Authorised, while approval below changes only
                     ' Authorised and leaves Status as loaded.
-                    Status = Enums.EcsStatus.ecsRejectedByApprover
+                    Status = EnumClass.EcsStatus.ecsRejectedByApprover
                     Authorised = 1
                     blnReject = True
                     Return (InsertUpdateRecord(2))

@@ -144,7 +144,7 @@ Partial Public Class bGuaranteeIssue
 
                 ' The DPG check below uses GuaranteeType as it stands after this call.
                 FillProperties()
-                If GuaranteeType = eGuaranteeType.DPG Then
+                If GuaranteeType = eGuaranteeType.DeferredPaymentGuarantee Then
                     rst = ddata.GetRecords(pAcno, pGntNo)
                     If Not rst Is Nothing AndAlso rst.Rows.Count > 0 Then
                         ' When no schedule rows exist, DPGRepaySchd is not assigned and keeps any

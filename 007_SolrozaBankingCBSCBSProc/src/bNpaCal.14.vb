@@ -257,7 +257,7 @@ Partial Public Class bNpaCal
                         .NpaReasion5 = IIf(blnExcessDP = True, 1, 0)
                         .NpaReasion7 = IIf(blnStockRenDate = True, 1, 0)
                         .OperatorID = pOpr
-                        .Status = SystemEnumerations.ActivationStatus.AuthorisationPending
+                        .Status = AuthorisationEnum.UnAuthorised
                         .IsReversed = 0
                         .InsertUpdateRecord(DataUpdateEnum.Insert)
                     End With
@@ -273,7 +273,7 @@ Partial Public Class bNpaCal
                             .NpaReasion5 = IIf(blnExcessDP = True, 1, 0)
                             .NpaReasion7 = IIf(blnStockRenDate = True, 1, 0)
                             .OperatorID = pOpr
-                            .Status = SystemEnumerations.ActivationStatus.Authorised
+                            .Status = AuthorisationEnum.Authorised
                             .InsertUpdateRecord(DataUpdateEnum.Update)
                         End With
                     End If
@@ -307,8 +307,8 @@ Partial Public Class bNpaCal
                     End If
                     ' The indicator 7 interest vouchers are posted only for banks that are neither
                     ' MCB nor UCB.
-                    If GetBankNature() <> BankTypeEnum.MCB Then
-                        If GetBankNature() <> BankTypeEnum.UCB Then
+                    If GetBankNature() <> BankNature.MCB Then
+                        If GetBankNature() <> BankNature.UCB Then
                             If lintDrIntIndicator = DrInterestIndicator.DoNotComputeInterest And ldblNPAProvisionInt > 0 Then
                                 GenerateIntInd7Vouchers(pAcno, pBaseType, ldblNPAProvisionInt, pBranchCode, pWorkingDate, pOpr, pEntryNode, "", pCurrencyCode)
                             End If
@@ -327,7 +327,7 @@ Partial Public Class bNpaCal
                             .NpaNature = NPANature.NPAInterestProvision
                             .NetAmount = .Provision
                             .OperatorID = pOpr
-                            .Status = SystemEnumerations.ActivationStatus.AuthorisationPending
+                            .Status = AuthorisationEnum.UnAuthorised
                             .IsReversed = 0
                             .ToGenerateVoucher = 1
                             ldblNPAProvInterest = .Provision
@@ -350,7 +350,7 @@ Partial Public Class bNpaCal
                             .NpaNature = NPANature.NPAPrincipalProvision
                             .NetAmount = .Provision
                             .OperatorID = pOpr
-                            .Status = SystemEnumerations.ActivationStatus.AuthorisationPending
+                            .Status = AuthorisationEnum.UnAuthorised
                             .IsReversed = 0
                             .ToGenerateVoucher = 1
                             ldblNPAProvPrin = .Provision

@@ -329,7 +329,7 @@ Partial Public Class bTrnFixedDeposit
     ''' Read-only like RenewalMode. The Short field becomes TrnFDPayRecOptionEnum through an
     ''' implicit conversion, so callers must not expect to assign it.
     ''' </summary>
-    Public ReadOnly Property RemainingAmountPayReceive() As TrnFDPayRecOptionEnum
+    Public ReadOnly Property RemainingAmountPayReceive() As TrnFDPayRecModeEnum
         Get
             Return mvarRemainingAmountPayReceive
         End Get

@@ -870,7 +870,7 @@ Public Class bTrnRemitDetails
     ''' match it returns Nothing, not an empty table, so callers must check for Nothing.
     ''' </summary>
     Public Function GetListForPrinting(ByVal iBranchId As Integer, ByVal vTrnDate As Object, ByVal SUBTRCODE As String,
-                                ByRef PrintStatus As PrintInstrumentEnum, ByRef BankSelection As BankSelectionEnum, ByVal lngRemBranchCode As Integer, ByVal pAcNo As Double,
+                                ByRef PrintStatus As PrintInstrumentEnum, ByRef BankSelection As Solroza.Banking.CBS.CBSData.dTrnRemitDetails.BankSelectionEnum, ByVal lngRemBranchCode As Integer, ByVal pAcNo As Double,
                                 Optional ByRef FromAutoNo As Object = Nothing, Optional ByRef ToAutoNo As Object = Nothing) As DataTable
 
         Dim objTrnClearing As Solroza.Banking.CBS.CBSData.dTrnRemitDetails
@@ -956,7 +956,7 @@ Public Class bTrnRemitDetails
     End Function
 
     Public Function GetListForDDIssueRegisterPrinting(ByVal mFormtype As GenerateAsciiFile, ByVal iBranchId As Integer, ByVal dblDDAcNo As Double, ByVal SUBTRCODE As String, ByVal iAdviceType As BCPOStatusEnum, ByVal vStartDate As Object, ByVal vEndDate As Object,
-                                                      ByRef BankSelection As BankSelectionEnum, ByVal lngRemBranchCode As Integer) As DataTable
+                                                      ByRef BankSelection As Solroza.Banking.CBS.CBSData.dTrnRemitDetails.BankSelectionEnum, ByVal lngRemBranchCode As Integer) As DataTable
         Dim objTrnClearing As Solroza.Banking.CBS.CBSData.dTrnRemitDetails
 
         Try
@@ -971,7 +971,7 @@ Public Class bTrnRemitDetails
     End Function
 
     Public Function GetListForDDAsciiAUCB(ByVal mFormtype As GenerateAsciiFile, ByVal iBranchId As Integer, ByVal dblDDAcNo As Double, ByVal SUBTRCODE As String, ByVal iAdviceType As BCPOStatusEnum, ByVal vStartDate As Object, ByVal vEndDate As Object,
-                                                      ByRef BankSelection As BankSelectionEnum, ByVal lngRemBranchCode As Integer, ByVal mWorkingDate As Object) As DataTable
+                                                      ByRef BankSelection As Solroza.Banking.CBS.CBSData.dTrnRemitDetails.BankSelectionEnum, ByVal lngRemBranchCode As Integer, ByVal mWorkingDate As Object) As DataTable
         Dim objTrnClearing As Solroza.Banking.CBS.CBSData.dTrnRemitDetails
 
         Try
@@ -1038,7 +1038,7 @@ Public Class bTrnRemitDetails
     ''' <summary>
     ''' A pass-through count from the data layer. The Short return type caps it at 32767.
     ''' </summary>
-    Public Function GetTotalNonPrintedInstrument(ByVal iBranchId As Integer, ByVal vTrnDate As Object, ByVal pSubTrCode As String, ByVal pBankSelection As BankSelectionEnum) As Short
+    Public Function GetTotalNonPrintedInstrument(ByVal iBranchId As Integer, ByVal vTrnDate As Object, ByVal pSubTrCode As String, ByVal pBankSelection As Solroza.Banking.CBS.CBSData.dTrnRemitDetails.BankSelectionEnum) As Short
 
         Dim objTrnClearing As Solroza.Banking.CBS.CBSData.dTrnRemitDetails = Nothing
 
