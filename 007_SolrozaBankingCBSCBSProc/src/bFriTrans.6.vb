@@ -562,7 +562,7 @@ Cont:
                         Particulars = "Dr. Account " & dr("fromacno") & " Fund Sweep In day End"
                         Amount = CDec(dr("Amount"))
                         .AcNo = Acno
-                        .AcType = AcType(Acno)
+                        .AcType = gAccountType(Acno)
                         .BranchCode = BranchCode
                         .TrnDate = WorkingDate
                         If IsDBNull(ValueDate) Then
@@ -580,7 +580,7 @@ Cont:
                         .EntryNode = NodeID
                         .EntryTime = Now
                         .OperatorID = UserId
-                        .Authorised = AuthorisationEnum.Authorised
+                        .Authorised = AuthorisedEnum.Authorised
                         .AuthorisationNode = NodeID
                         .AuthorisationTime = Now
                         .Supervisor = UserId
@@ -601,7 +601,7 @@ Cont:
                         Particulars = "Dr. Account " & dr("fromacno") & " Fund Sweep In day End"
                         Amount = CDec(dr("Amount"))
                         .AcNo = Acno
-                        .AcType = AcType(Acno)
+                        .AcType = gAccountType(Acno)
                         .BranchCode = BranchCode
                         .TrnDate = WorkingDate
                         If IsDBNull(ValueDate) Then
@@ -619,7 +619,7 @@ Cont:
                         .EntryNode = NodeID
                         .EntryTime = Now
                         .OperatorID = UserId
-                        .Authorised = AuthorisationEnum.Authorised
+                        .Authorised = AuthorisedEnum.Authorised
                         .AuthorisationNode = NodeID
                         .AuthorisationTime = Now
                         .Supervisor = UserId

@@ -955,7 +955,7 @@ Public Class bTrnRemitDetails
         End Try
     End Function
 
-    Public Function GetListForDDIssueRegisterPrinting(ByVal mFormtype As GenerateAsciiFile, ByVal iBranchId As Integer, ByVal dblDDAcNo As Double, ByVal SUBTRCODE As String, ByVal iAdviceType As BCPOStatusEnum, ByVal vStartDate As Object, ByVal vEndDate As Object,
+    Public Function GetListForDDIssueRegisterPrinting(ByVal mFormtype As Solroza.Banking.CBS.CBSData.dTrnRemitDetails.GenerateAsciiFile, ByVal iBranchId As Integer, ByVal dblDDAcNo As Double, ByVal SUBTRCODE As String, ByVal iAdviceType As BCPOStatusEnum, ByVal vStartDate As Object, ByVal vEndDate As Object,
                                                       ByRef BankSelection As Solroza.Banking.CBS.CBSData.dTrnRemitDetails.BankSelectionEnum, ByVal lngRemBranchCode As Integer) As DataTable
         Dim objTrnClearing As Solroza.Banking.CBS.CBSData.dTrnRemitDetails
 
@@ -970,7 +970,7 @@ Public Class bTrnRemitDetails
         End Try
     End Function
 
-    Public Function GetListForDDAsciiAUCB(ByVal mFormtype As GenerateAsciiFile, ByVal iBranchId As Integer, ByVal dblDDAcNo As Double, ByVal SUBTRCODE As String, ByVal iAdviceType As BCPOStatusEnum, ByVal vStartDate As Object, ByVal vEndDate As Object,
+    Public Function GetListForDDAsciiAUCB(ByVal mFormtype As Solroza.Banking.CBS.CBSData.dTrnRemitDetails.GenerateAsciiFile, ByVal iBranchId As Integer, ByVal dblDDAcNo As Double, ByVal SUBTRCODE As String, ByVal iAdviceType As BCPOStatusEnum, ByVal vStartDate As Object, ByVal vEndDate As Object,
                                                       ByRef BankSelection As Solroza.Banking.CBS.CBSData.dTrnRemitDetails.BankSelectionEnum, ByVal lngRemBranchCode As Integer, ByVal mWorkingDate As Object) As DataTable
         Dim objTrnClearing As Solroza.Banking.CBS.CBSData.dTrnRemitDetails
 
