@@ -421,7 +421,7 @@ Partial Public Class bDepositBooking
                 ' For accounts whose debit interest indicator is CreditBalance or AlternateDrCr,
                 ' outside credit societies, the whole payment goes to principal, e.g. 5000 paid
                 ' splits as 0, 0, 0, 5000.
-                If pobjAccounts.AccountMaster.InterestIndDr = InterestIndType.CreditBalance Or pobjAccounts.AccountMaster.InterestIndDr = InterestIndType.AlternateDrCr Then
+                If pobjAccounts.AccountMaster.InterestIndDr = InterestIndEnum.CreditBalance Or pobjAccounts.AccountMaster.InterestIndDr = InterestIndEnum.AlternateDrCr Then
                     If GetBankNature() <> BankNature.CreditSociety Then
                         vsCharges3 = 0
                         vsInterest3 = 0
