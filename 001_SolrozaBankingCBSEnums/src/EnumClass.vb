@@ -864,9 +864,6 @@ Public Class EnumClass
         MCB
         AP
         Nationalised
-        SBBank
-        BranchBanking
-        CBIBankGroup
         ELockerRent
         EBank
     End Enum
@@ -1145,6 +1142,8 @@ Public Class EnumClass
         Extension_Counter
         ID_BANK_NORTH_EAST_SMALL_FINANCE
         ID_BANK_PACKS
+        SBBank
+        CBIBankGroup
     End Enum
 
     Public Enum BankNatureLDB
