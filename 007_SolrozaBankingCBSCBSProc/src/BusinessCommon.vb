@@ -622,17 +622,7 @@ Partial Public Class BusinessCommon
         End Try
     End Function
 
-    ' Plain form: the stored-procedure route is not in the code, so the voucher is inserted
-    ' through the record insert of bDailyTransactions, which callers use on their other path.
-    Public Function InsertThruSP(ByRef pDailyTrn As bDailyTransactions) As Boolean
-        Try
-            Return pDailyTrn.InsertUpdateRecord(DataUpdateEnum.Insert)
-        Catch ex As Exception
-            Throw LANVOVEXError(ex, "InsertThruSP", "BusinessCommon")
-        End Try
-    End Function
-
-    ' Plain form, as InsertThruSP: the offline row (pAuto, pTrnDate, pBranchCode) is reposted
+    ' Plain form, as basGen.InsertThruSP: the offline row (pAuto, pTrnDate, pBranchCode) is reposted
     ' through the record insert; the offline row itself is left as it is.
     Public Function InsertThruSP_ARS(ByRef pDailyTrn As bDailyTransactions, ByVal pAuto As Long, ByVal pTrnDate As Date, ByVal pBranchCode As Integer) As Boolean
         Try

@@ -3,7 +3,7 @@ Imports System.Data.OleDb
 Imports System.Configuration
 Imports System.Globalization
 Imports Solroza.Banking.CBS.Enums.EnumClass
-Module basGen
+Public Module basGen
     Private Const modName As String = "basGen"
     Public Conn As OleDbConnection
     Private Const ERRORLOGFILE As String = "Error.log"
