@@ -495,7 +495,7 @@ Public Class bTrnTellerReversals
                     .CashierID = mvarOperator
                     .CashierNumber = mvarOperator
 
-                    .OptionId = efpTellersReversal
+                    .OptionId = eReceiptPayment.IntraTellerReversalTeller1
                     ' The reversal posts as a credit at rate 1, so CurrencyAmount always equals
                     ' Amount. It is marked authorised and reversed and is not sent for
                     ' authorisation.

@@ -302,6 +302,16 @@ Partial Public Class uCleringTransactions
         End Try
     End Function
 
+    ' Plain form: this class has no posting routine of its own, so posting runs through bClearingTransactions.PostClearing.
+    Public Function PostClearing(ByVal BranchID As Integer, ByVal vrClgDate As Object, Optional ByRef iClgType As Object = Nothing, Optional ByRef vrlgRecNo As Object = Nothing) As Boolean
+        Dim objClg As New bClearingTransactions
+        objClg.OperatorID = Operator_Renamed
+        objClg.Supervisor = Supervisor
+        objClg.EntryNode = EntryNode
+        PostClearing = objClg.PostClearing(BranchID, vrClgDate, iClgType, vrlgRecNo)
+        ErrorStr = ErrorStr & objClg.ErrorStr
+    End Function
+
     ''' <summary>
     ''' Expects the branch codes "|"-separated with a trailing "|". The loop stops at UBound - 1, so
     ''' the segment after the last "|" is never posted. Only the result for the last branch posted
@@ -355,9 +365,9 @@ Partial Public Class uCleringTransactions
                     iBrCode = CInt(vrBranchIDs(ctr))
                     ' As in posting, 99 passes Nothing as the clearing type.
                     If intClgTp = 99 Then
-                        Poststatus = ReleaseClearingNew(iBrCode, vrClgDate, Nothing, Nothing)
+                        Poststatus = ReleaseClearing(iBrCode, vrClgDate, Nothing, Nothing)
                     Else
-                        Poststatus = ReleaseClearingNew(iBrCode, vrClgDate, intClgTp, Nothing)
+                        Poststatus = ReleaseClearing(iBrCode, vrClgDate, intClgTp, Nothing)
                     End If
                 Next ctr
                 If Poststatus = True Then

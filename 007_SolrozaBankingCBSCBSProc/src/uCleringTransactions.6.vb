@@ -316,7 +316,7 @@ Partial Public Class uCleringTransactions
                 End If
             ElseIf Posting_Cr = ClearingPostCreditEnum.ClearingTypeCredit Then
                 ' Release always passes no clearing type.
-                Dim ts As Boolean = ReleaseClearingNew(iBranch, vTrnDate, Nothing, vPostStr)
+                Dim ts As Boolean = ReleaseClearing(iBranch, vTrnDate, Nothing, vPostStr)
                 If ts = False Then
                     strEventMsg = ErrorStr & String.Format(GetBusinessMessage(BusinessResource.CommonResource2, "Msg0279"), iTrnAuto)
                     RaiseEvent PostCreditEvent(strEventMsg)

@@ -171,7 +171,7 @@ Partial Public Class uCleringTransactions
                                                         ' The loan record is saved even if marking the
                                                         ' schedule failed, because BolRet is overwritten
                                                         ' here.
-                                                        BolRet = .InsertUpdateRecord()
+                                                        BolRet = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                                                     End With
                                             End Select
                                         End With
@@ -183,7 +183,7 @@ Partial Public Class uCleringTransactions
                                     ObjTrnGovernment = New bTrnGovernment
                                     If ObjTrnGovernment.GetRecord(ValueAuto, ValueDate, BranchCode) Then
                                         ObjTrnGovernment.Valid = 1
-                                        ObjTrnGovernment.InsertUpdateRecord()
+                                        ObjTrnGovernment.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                                     End If
                                 End If
                                 'UTILITY
@@ -191,7 +191,7 @@ Partial Public Class uCleringTransactions
                                     objTrnUtility = New bTrnUtility
                                     If objTrnUtility.GetRecord(ValueAuto, ValueDate, BranchCode) Then
                                         objTrnUtility.Valid = 1
-                                        objTrnUtility.InsertUpdateRecord()
+                                        objTrnUtility.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                                     End If
                                 End If
 
@@ -216,7 +216,7 @@ Partial Public Class uCleringTransactions
                                             .Supervisor = Operator_Renamed
                                             .remtnode = EntryNode
                                             .realisedate = WorkingDate
-                                            .InsertUpdateRecord()
+                                            .InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                                             .SaveAll()
                                         End If
                                     End With
@@ -230,7 +230,7 @@ Partial Public Class uCleringTransactions
                                         ' For draft issues the second "@" part is passed first
                                         ' and the first part second.
                                         If .GetRecord(lparticulars(1), lparticulars(0), True, False) Then
-                                            .InsertUpdateRecord()
+                                            .InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                                             ObjTrnOccObc.SaveAll()
                                         End If
                                     End With
