@@ -2512,6 +2512,12 @@ Public Class EnumClass
         OptIntPayment
     End Enum
 
+    ' Choice for GetGovtUtilAcList: dDeliveryChennels lists accountnature 6 GLs for 1 and accountnature 10 GLs otherwise.
+    Public Enum eGovtUtil
+        Utility = 1
+        Govt = 2
+    End Enum
+
     Public Enum eGuaranteeStatus
         Retired
         eExpired
@@ -5253,6 +5259,16 @@ Public Class EnumClass
         TDSPayToGov
         AddTDSForPassbookHolder
         TDSApplyFromIntApply
+    End Enum
+
+    ' TDSMaster.Accounting: 1 = interest transferred to the interest account (the value the other TDS callers set).
+    Public Enum TDSAccountingEnum
+        enmTrfToIntAcc = 1
+    End Enum
+
+    ' TDSMaster.ReversalInd: 1 = debit reversal (the value the other TDS callers set).
+    Public Enum TDSReversalIndEnum
+        enmDebitReversal = 1
     End Enum
 
     Public Enum TernaryEnum

@@ -189,10 +189,10 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                 .TaxRate = pTaxRate
                 .TDSAmount = pTaxAmt
                 .DailyAuto = lngDailyAuto
-                .Accounting = enmTrfToIntAcc
+                .Accounting = TDSAccountingEnum.enmTrfToIntAcc
                 .ProvisionDate = CloseDate
                 .TrnDate = CloseDate
-                .ReversalInd = enmDebitReversal
+                .ReversalInd = TDSReversalIndEnum.enmDebitReversal
                 .TDSOperationsType = TDSOperationsEnum.TDSApplyFromIntApply
                 .IsEntryFromIntApply = True
                 ' Returns the result of inserting the new TDS row; failures other than exceptions

@@ -344,7 +344,7 @@ Partial Public Class bDepositBooking
             ' in FillLoanInfo.
             If (((mLoanRepayWithBreakup = LoanRepayBreakUpType.IntOnDemandType) OrElse (GetBankNature() = BankNature.Corporative) OrElse _
             (GetBankNature() = BankNature.Federation) OrElse (GetBankNature() = BankNature.CooperativeBank)) _
-            And (bytGenerateRecPayvch = GenVchWithPaymentInstrn)) Then
+            And (bytGenerateRecPayvch = YesNoEnum.Yes)) Then
                 ShowExtraLoanDtl(pobjAccounts, pAmount, pWorkingDate)
             Else
                 FillLoanInfo(pobjAccounts, pAmount)

@@ -109,7 +109,7 @@ Public Class bDepositRatePatternFixedFloat : Inherits BusinessCommon
                 ElseIf DateAdd(DateInterval.Month, GetDoubleValue(rsRingProcedures.Rows(intcount).Item("upto10")), rsRingProcedures.Rows(intcount).Item("firstinstdate")) = dtWorkingDate Then
                     RateOfInterest = GetDecimalValue(GetDoubleValue(rsRingProcedures.Rows(intcount).Item("Rate10")))
                 End If
-                If objAccounts.GetInterestDetailsRecord(2, i, lAcno) Then
+                If objAccounts.GetInterestDetailsRecord(2, i, lAcno, Nothing) Then
                     If objAccounts.IsValidAccount Then
                         ' The result tells whether an interest record exists for the account
                         ' on this date; it chooses add or edit mode when the rate is saved.

@@ -257,7 +257,7 @@ Partial Public Class bFDInterest
                                     End If
                                     .EntryNode = mvarNodeid
                                     .AuthorisationNode = mvarNodeid
-                                    If .InsertUpdateRecord(eCommonFields.eCurrAmt) Then
+                                    If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                         mTotalCompoundAmt = mTotalCompoundAmt + mDistAmt
                                         mCustomerDetailsLUT = mCustomerDetailsLUT & pAcNoECS & "=" & 100 & " / "
 
@@ -441,7 +441,7 @@ Partial Public Class bFDInterest
                                 ' A share is counted in the total and the narration only if its
                                 ' insert succeeds, so the combined debit matches the credits
                                 ' actually posted.
-                                If .InsertUpdateRecord(eCommonFields.eCurrAmt) Then
+                                If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                     mTotalCompoundAmt = mTotalCompoundAmt + mDistAmt
                                     mCustomerDetailsLUT = mCustomerDetailsLUT & vACNos(I) & "=" & vLienratios(I) & " / "
                                 End If

@@ -191,7 +191,7 @@ Partial Public Class bInsuranceSlablDtlColl
                         blnInsUpdInPool = False
                         If blnForUpdate Then
                             If Not IsDummy Then
-                                MyObjInsSlabDtl.Flag = CommonDatabaseLayer.Add_Edit_Delete
+                                MyObjInsSlabDtl.Flag = DataUpdateEnum.InsertUpdate
                                 MyObjInsSlabDtl.DummyNodeId = DummyNodeId
                                 blnInsUpdInPool = True
                             End If
