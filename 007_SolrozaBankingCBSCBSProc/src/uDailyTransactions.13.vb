@@ -67,7 +67,7 @@ Partial Public Class uDailyTransactions
                         ' Balance posting for everything but recovery-loan vouchers is left to the
                         ' data layer, keyed by account, nature, process type, base type and
                         ' branch.
-                        UpdateAccounts = objTrans.UpdateBalance(mvarAcNo, mvarCrDr, mvarAmount, TrnProcessType, mvarBaseType, mvarBranchCode)
+                        UpdateAccounts = objTrans.UpdateBalance(mvarAcNo, CShort(mvarCrDr), mvarAmount, TrnProcessType, CShort(mvarBaseType), mvarBranchCode)
                     End If
                 ElseIf (TrnProcessType = TransProcessEnum.TransInComplete) And (mvarStatus = TransStatusEnum.UnAuthorisedStatus) Then
                     If (mvarVoucherType = VoucherTypesEnum.RecoverLoans Or mvarVoucherType = VoucherTypesEnum.RecoveryLoans) Then _
@@ -80,7 +80,7 @@ Partial Public Class uDailyTransactions
                 ' balance, whatever TrnProcessType is. The same grouping applies to the rejection
                 ' and deletion tests below.
                 If TrnProcessType = TransProcessEnum.TransAuthorisation And Not mvarOffLineInd = OffLineIndEnum.OffLine Or PostOffLine Then
-                    UpdateAccounts = objTrans.UpdateBalance(mvarAcNo, mvarCrDr, mvarAmount, TrnProcessType, mvarBaseType, mvarBranchCode)
+                    UpdateAccounts = objTrans.UpdateBalance(mvarAcNo, CShort(mvarCrDr), mvarAmount, TrnProcessType, CShort(mvarBaseType), mvarBranchCode)
                 End If
                 If TrnProcessType = TransProcessEnum.TransRejection And Not mvarOffLineInd = OffLineIndEnum.OffLine Or PostOffLine Then
                     ' Rejection only closes the deposit for recovery-loan vouchers whose nature
@@ -91,7 +91,7 @@ Partial Public Class uDailyTransactions
                     ' Deletions with TrnType 26 or above, or VoucherType 1011 or 1012, report
                     ' success without touching any balance or cheque indicator.
                     If TrnType >= 26 Or VoucherType = 1011 Or VoucherType = 1012 Then Return True
-                    UpdateAccounts = objTrans.UpdateBalance(mvarAcNo, mvarCrDr, mvarAmount, TrnProcessType, mvarBaseType, mvarBranchCode)
+                    UpdateAccounts = objTrans.UpdateBalance(mvarAcNo, CShort(mvarCrDr), mvarAmount, TrnProcessType, CShort(mvarBaseType), mvarBranchCode)
                     'DD,PO,TR,TB,MT cheque deletions in savings bank F7 account 
                     If (mvarBaseType = BaseTypeEnum.Deposits Or mvarBaseType = BaseTypeEnum.LoansAndAdvances) And CrDr > 3 And (TrnType = 21 Or TrnType = 15) And GetBankNature() <> BankNature.SB2 And GetBankNature() <> BankNature.SB2LB And GetBankNature() <> BankNature.SB2CB And (ConfigurationManager.AppSettings("BankShortName") & "").ToUpper <> "MIDETIA" Then
                         If VoucherType = VoucherTypesEnum.DemandDrafts Then objTrans.UpdateAccountMastForInd7Int(mvarAcNo, mvarAmount, 1)

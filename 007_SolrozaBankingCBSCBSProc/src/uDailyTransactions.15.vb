@@ -373,7 +373,7 @@ Partial Public Class uDailyTransactions
                 If odtTrnLst.Rows.Count <> 0 Then
                     For Each dTRow As DataRow In odtTrnLst.Rows
                         dblTotLekage = 0
-                        iTmpAutoNo = IntNotNull(dTRow("Auto"))
+                        iTmpAutoNo = CInt(Val(dTRow("Auto") & ""))
                         vTmpTrnDt = dTRow("TrnDate")
                         ' Rows with no remittance detail keep cmexch at 0. Otherwise it is
                         ' exchange plus commission, for example 25 + 10 = 35.

@@ -351,7 +351,7 @@ Partial Public Class uDailyTransactions
 
             ' When the account type is not found, the GL account stays 0 and the contra voucher
             ' below is skipped.
-            If MyClsAccountType.GetRecord(AccountTypeCode(dblAcNo), System.Enum.Parse(GetType(CurrencyTypeEnum), gAcCurrency(dblAcNo), True)) = True Then
+            If MyClsAccountType.GetRecord(gAccountType(dblAcNo), gAcCurrency(dblAcNo)) = True Then
                 IntPayableGLAccount = MyClsAccountType.InterestPayableAccount
             End If
 

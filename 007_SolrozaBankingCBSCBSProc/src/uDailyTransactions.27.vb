@@ -480,5 +480,34 @@ Partial Public Class uDailyTransactions
         End Try
     End Function
 
+    ' Plain form written from its caller DeleteTransferBatch, following bDailyTransactions.DeleteTrn:
+    ' the voucher is saved as deleted and its balance effect reversed through the TransDeletion path
+    ' of InsertUpdateRecord. pForTrfdel is taken as in MarkForDeletion; the batch flag already tells it.
+    Private Function DeleteTrn(ByVal pBranchId As Integer, ByVal pTrnDate As Object, ByVal pRecordNo As Integer, ByVal pDelSpr As Integer, ByVal pDelNode As Integer, Optional ByVal pForTrfdel As Boolean = False) As Boolean
+        Try
+            If Not GetRecord(pBranchId, pTrnDate, pRecordNo, Nothing) Then
+                ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0179") & "|"
+                Return False
+            End If
+            If (mvarStatus = 1) Then
+                ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0237") & "|"
+                Return False
+            End If
+            If (mvarAuthorised = 1) Then
+                ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0238") & "|"
+                Return False
+            End If
+            CorrectionTime = Now
+            CorrectionAuthoriser = pDelSpr
+            CorrectionNode = pDelNode
+            DeleteFlag = 1
+            mvarStatus = 1
+            TrnProcessType = TransProcessEnum.TransDeletion
+            Return InsertUpdateRecord(DataUpdateEnum.Update)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "DeleteTrn", g_modName)
+        End Try
+    End Function
+
 #End Region
 End Class

@@ -94,6 +94,36 @@ Partial Public Class uDailyTransactions
         End Try
     End Function
 
+    ' Plain form written from its caller InsertUpdateRecord, following UpdateMTTT_Transactions: a new
+    ' voucher that carries pointer details (PointerTrans set) stores them with its own keys, and a
+    ' deleted voucher closes its batch's pointer entries through DeletePointerTrans.
+    Private Sub UpdatePointerTransactions(ByRef UpdateMode As DataUpdateEnum)
+        Try
+            If PointerTrans Is Nothing Or PostOffLine Then Exit Sub
+            If TrnProcessType = TransProcessEnum.TransInserted Or TrnProcessType = TransProcessEnum.TransGenVchNo Then
+                With PointerTrans
+                    .RefDailyAutoNo = Auto_Renamed
+                    .TrnDate = TrnDate
+                    .BranchCode = BranchCode
+                    .AcNo = AcNo
+                    .CrDr = CrDr
+                    .Amount = Amount
+                    .ScrollID = ScrollID
+                    .TDBatchNumber = TDBatchNumber
+                    .VoucherType = VoucherType
+                    .VoucherTakenFrom = VoucherTakenFrom
+                    .OperatorID = Operator_Renamed
+                    .CurrencyCode = CurrencyCode
+                    .InsertUpdateRecord(UpdateMode)
+                End With
+            ElseIf TrnProcessType = TransProcessEnum.TransDeletion Then
+                DeletePointerTrans(TDBatchNumber, TrnDate, BranchCode, mvarTransactionCode)
+            End If
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "UpdatePointerTransactions", g_modName)
+        End Try
+    End Sub
+
     'Currently it is added for CashTransaction
     '********************************************************************
     'Name: DeletePointerTrans

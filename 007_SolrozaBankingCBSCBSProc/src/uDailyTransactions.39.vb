@@ -424,7 +424,7 @@ Partial Public Class uDailyTransactions
                     .InterestRates.CreationDate = Me.TrnDate
                     .InterestRates.StartingDate = .InterestRates.CreationDate
                     .InterestRates.EndingDate = "31-12-2025"
-                    .InterestRates.InsertUpdateRecord()
+                    .InterestRates.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
 
                     mVarLoanDetails = New Solroza.Banking.CBS.CBSData.dLoanDetails
                     ' Instalment count, first instalment date and maturity come from the
@@ -472,7 +472,7 @@ Partial Public Class uDailyTransactions
                     If A.AccountTypeBranch.GetRecord(A.AcType, A.BranchCode, A.CurrencyCode) Then
                         clsLimit.AcTypeMaxLimitAllowedPerAc = A.AccountTypeBranch.MaxLimitAllowedPerAc
                     End If
-                    clsLimit.InsertUpdateRecord()
+                    clsLimit.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
 
                     Dim Tmsg As String = ""
                     mVarLoanDetails = New Solroza.Banking.CBS.CBSData.dLoanDetails
@@ -487,7 +487,7 @@ Partial Public Class uDailyTransactions
 
                     .LoanDetails.Principle = pPriciple
                     If .LoanDetails.myDisbSchdColl.Add(A.AcNo, 1, A.OpeningDate, pPriciple, A.OpeningDate, 0, Me.Operator_Renamed, Me.Operator_Renamed, 1, 0, A.BranchCode) Then
-                        .LoanDetails.UpdateDisbSchd()
+                        .LoanDetails.UpdateDisbSchd(EnumClass.DataUpdateEnum.Insert)
                     End If
 
                 End If

@@ -387,6 +387,19 @@ Partial Public Class uDailyTransactions
         End Try
     End Function
 
+    ' Plain form written from its caller IsValidAccount, following bDailyTransactions.IsValidCustomer:
+    ' the account's customer must have a record; no text is added here.
+    Private Function IsValidCustomer(ByVal lgCustNo As Integer) As Boolean
+        Dim objCustomer As New bCustomer
+        Try
+            Return objCustomer.GetRecord(lgCustNo)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "IsValidCustomer", g_modName)
+        Finally
+            objCustomer = Nothing
+        End Try
+    End Function
+
     ''' <summary>
     ''' Always returns True when the account's branch is not offline. When it is offline, four
     ''' warning lines with balance and limits are added. False is returned only for a debit whose

@@ -231,7 +231,7 @@ Partial Public Class uDailyTransactions
                             .RenewalDate = DateAdd(DateInterval.Day, TODValidPeriod - 1, pTrnDate)
                             .DocRenewalDate = .RenewalDate
                             .StockRenewalDate = .RenewalDate
-                            .Status = STATUSActive
+                            .Status = LimitsStatusEnum.EnumLimit_Pending
                             .Authorised = YesNoEnum.No
                             .MarginPercentage = 0
                             .Operator_Renamed = pOpr
@@ -243,7 +243,7 @@ Partial Public Class uDailyTransactions
                                 If objTrans Is Nothing Then
                                     objTrans = New dDailytransactions
                                 End If
-                                objTrans.InsertSBCATODEntry(pAutoNo, pBranchCode, pTrnDate, pAcno, .LimitNumber, .CustCreditLineNo, pOpr, pEntryNode, TODN_CREDIT_LINE, 1)
+                                objTrans.InsertSBCATODEntry(pAutoNo, pBranchCode, pTrnDate, pAcno, .LimitNumber, .CustCreditLineNo, pOpr, pEntryNode, AuthorisationEnum.UnAuthorised, 1)
                             End If
                         End With
                     End If
