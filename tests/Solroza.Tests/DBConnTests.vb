@@ -23,28 +23,33 @@ Public Class DBConnTests
     Public Sub SavedFileIsReadBackAsTheConnectionStringTyped()
         Dim sDir As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(sDir)
+        Dim sWasDir As String = Directory.GetCurrentDirectory()
         Directory.SetCurrentDirectory(sDir)
-        Using frm As New DBConn.frmDBConn
-            frm.Show()
-            AnswerDialogs(frm)
-            Field(Of TextBox)(frm, "txtServerName").Text = "localhost"
-            Field(Of TextBox)(frm, "txtDBName").Text = "CBS"
-            Field(Of TextBox)(frm, "txtUserID").Text = "cbsuser"
-            Field(Of TextBox)(frm, "txtPassword").Text = "secret"
-            Field(Of Button)(frm, "btnSave").PerformClick()
+        Try
+            Using frm As New DBConn.frmDBConn
+                frm.Show()
+                AnswerDialogs(frm)
+                Field(Of TextBox)(frm, "txtServerName").Text = "localhost"
+                Field(Of TextBox)(frm, "txtDBName").Text = "CBS"
+                Field(Of TextBox)(frm, "txtUserID").Text = "cbsuser"
+                Field(Of TextBox)(frm, "txtPassword").Text = "secret"
+                Field(Of Button)(frm, "btnSave").PerformClick()
 
-            Dim sRead As String = New Solroza.General.clsFunctions().GetStringFromEncryptedFile(Path.Combine(sDir, "cbsdbconn.txt"))
-            Assert.Equal("Server=localhost;database=CBS;User ID=cbsuser;Password= secret;Pooling=True;Max Pool Size=200;Application Name=iCBSNET", sRead)
+                Dim sRead As String = New Solroza.General.clsFunctions().GetStringFromEncryptedFile(Path.Combine(sDir, "cbsdbconn.txt"))
+                Assert.Equal("Server=localhost;database=CBS;User ID=cbsuser;Password= secret;Pooling=True;Max Pool Size=200;Application Name=iCBSNET", sRead)
 
-            ' Choosing the product again reads the file back into the fields.
-            Dim cmb As ComboBox = Field(Of ComboBox)(frm, "cmbProd")
-            cmb.SelectedIndex = 1
-            Assert.Equal("", Field(Of TextBox)(frm, "txtServerName").Text)
-            cmb.SelectedIndex = 0
-            Assert.Equal("localhost", Field(Of TextBox)(frm, "txtServerName").Text)
-            Assert.Equal("CBS", Field(Of TextBox)(frm, "txtDBName").Text)
-            Assert.Equal("cbsuser", Field(Of TextBox)(frm, "txtUserID").Text)
-        End Using
+                ' Choosing the product again reads the file back into the fields.
+                Dim cmb As ComboBox = Field(Of ComboBox)(frm, "cmbProd")
+                cmb.SelectedIndex = 1
+                Assert.Equal("", Field(Of TextBox)(frm, "txtServerName").Text)
+                cmb.SelectedIndex = 0
+                Assert.Equal("localhost", Field(Of TextBox)(frm, "txtServerName").Text)
+                Assert.Equal("CBS", Field(Of TextBox)(frm, "txtDBName").Text)
+                Assert.Equal("cbsuser", Field(Of TextBox)(frm, "txtUserID").Text)
+            End Using
+        Finally
+            Directory.SetCurrentDirectory(sWasDir)
+        End Try
     End Sub
 
 End Class
