@@ -34,4 +34,19 @@ Public Class CBSProcCoreTests
         ' The clearing check lets a post-dated cheque pass.
         Assert.True(bc.IsDateValidCLG(#7/11/2024#, #7/10/2024#, msg, 6))
     End Sub
+
+    <Fact>
+    Public Sub ChargeBlocksRoundUpToWholeUnits()
+        Dim cc As New bChargeCalc
+        Assert.Equal(3.0, cc.Ceil(2.1))
+        Assert.Equal(2.0, cc.Ceil(2))
+        Assert.Equal(-2.0, cc.Ceil(-2.5))
+    End Sub
+
+    <Fact>
+    Public Sub RemittanceParameterNeedsAnAccountNumber()
+        Dim rp As New bRemitParameters
+        Assert.False(rp.IsValidAccount(0, Solroza.Banking.CBS.Enums.EnumClass.RemittanceParam.DD))
+        Assert.Contains(New BusinessCommon().GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1108").Trim(), rp.ErrorStr)
+    End Sub
 End Class
