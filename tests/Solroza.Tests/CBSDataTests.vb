@@ -42,4 +42,25 @@ Public Class CBSDataTests
         Assert.Equal("Year 01-Apr-2024 $ODD,1 kept", rep.DecodeFormat("Year $FIRSTFINDT,1 $ODD,1 kept", "10-May-2024", "Bank", "Main"))
     End Sub
 
+    <Fact>
+    Public Sub InwardClearingRowsGoToTheTableOfTheirMonth()
+        Assert.Equal("ctsiwdetail0324", New dClearingTransactions().GetCTSInwardClgTableName(#3/15/2024#))
+    End Sub
+
+    <Fact>
+    Public Sub ChangeHistoryCodesConvertBothWays()
+        Dim ch As New dChangeHistory
+        Assert.Equal("6566", ch.ConvertAPP("AB"))
+        Assert.Equal("AB", ch.ConvertAPP("6566"))
+        Assert.Equal("", ch.ConvertAPP(""))
+    End Sub
+
+    <Fact>
+    Public Sub ReceiptAmountsReadBlankAsZeroAndRefuseText()
+        Dim rp As New dReceiptPayment
+        Assert.Equal(0.0, rp.getDoubleValue(DBNull.Value))
+        Assert.Equal(12.5, rp.getDoubleValue(" 12.5 "))
+        Assert.ThrowsAny(Of FormatException)(Function() rp.getDoubleValue("abc"))
+    End Sub
+
 End Class
