@@ -49,4 +49,13 @@ Public Class CBSProcCoreTests
         Assert.False(rp.IsValidAccount(0, Solroza.Banking.CBS.Enums.EnumClass.RemittanceParam.DD))
         Assert.Contains(New BusinessCommon().GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1108").Trim(), rp.ErrorStr)
     End Sub
+
+    <Fact>
+    Public Sub CourierNeedsACompanyName()
+        Dim cm As New bCourierMaster With {.CompanyName = "  "}
+        Assert.False(cm.IsValid())
+        Assert.NotEqual("", cm.ErrorStr.Trim())
+        cm.CompanyName = "Blue Dart"
+        Assert.True(cm.IsValid())
+    End Sub
 End Class
