@@ -777,6 +777,22 @@ Partial Public Class DataCommon
         End If
 
     End Function
+    ''' <summary>
+    ''' Runs a parameterised select on the instance connection and closes it. The adapter fills
+    ''' the table the way OpenDataTable does, so the rows can be saved back with UpdateDataTable.
+    ''' </summary>
+    Protected Function OpenCommandTable(ByVal cmd As Common.DbCommand, ByVal pTableName As String) As DataTable
+        Dim dt As New DataTable(pTableName)
+        Try
+            Using da As Common.DbDataAdapter = Common.DbProviderFactories.GetFactory(cmd.Connection).CreateDataAdapter()
+                da.SelectCommand = cmd
+                da.Fill(dt)
+            End Using
+            Return dt
+        Finally
+            cnClose()
+        End Try
+    End Function
     Public Function OpenDataTable(ByVal strSQL As String, ByRef dtTable As DataTable, Optional ByVal TableName As String = "", Optional ByVal pCloseConn As Boolean = True) As DataTable
         Dim objDA As Common.DbDataAdapter
         Try

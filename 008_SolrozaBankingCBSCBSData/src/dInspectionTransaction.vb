@@ -29,7 +29,7 @@ Public Class dInspectionTransaction
             If sQuery IsNot Nothing AndAlso sQuery.Trim <> "" Then Return OpenDataTable(sQuery, TableName)
             Dim cmd As DbCommand = GetDataCommand(dbHelper.GetSelectQuery(TableName) & " WHERE Auto=@Auto")
             cmd.Parameters.Add(GetDBParameter(cmd, "@Auto", System.Data.DbType.Int32, lngAuto))
-            Return OpenCommandTable(cmd)
+            Return OpenCommandTable(cmd, TableName)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
@@ -52,7 +52,7 @@ Public Class dInspectionTransaction
             Dim cmd As DbCommand = GetDataCommand(dbHelper.GetSelectQuery(TableName) & " WHERE Acno=@Acno AND " & _
                                                   GetIsNullForSQL() & "(Authorised,0)=0 AND " & GetIsNullForSQL() & "(StatusInd,0)<>9 ORDER BY Auto")
             cmd.Parameters.Add(GetDBParameter(cmd, "@Acno", System.Data.DbType.Double, dblAcNo))
-            Return OpenCommandTable(cmd)
+            Return OpenCommandTable(cmd, TableName)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetListForAuthorisation", gModuleName)
         End Try
@@ -121,7 +121,7 @@ Public Class dInspectionTransaction
             cmd.Parameters.Add(GetDBParameter(cmd, "@TBranch", System.Data.DbType.Int32, pTBranchCode))
             cmd.Parameters.Add(GetDBParameter(cmd, "@FAcno", System.Data.DbType.Double, pFAcno))
             cmd.Parameters.Add(GetDBParameter(cmd, "@TAcno", System.Data.DbType.Double, pTAcno))
-            Return OpenCommandTable(cmd)
+            Return OpenCommandTable(cmd, TableName)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetInspectionGenerateRecord", gModuleName)
         End Try
@@ -132,23 +132,6 @@ Public Class dInspectionTransaction
             Dim o As Object = cmd.ExecuteScalar()
             If o Is Nothing OrElse IsDBNull(o) Then Return 0
             Return CInt(o)
-        Finally
-            cnClose()
-        End Try
-    End Function
-
-    ''' <summary>
-    ''' Runs a parameterised select on the instance connection and closes it. The adapter fills
-    ''' the table the way OpenDataTable does, so the rows can be saved back with UpdateDataTable.
-    ''' </summary>
-    Private Function OpenCommandTable(ByVal cmd As DbCommand) As DataTable
-        Dim dt As New DataTable(TableName)
-        Try
-            Using da As DbDataAdapter = DbProviderFactories.GetFactory(cmd.Connection).CreateDataAdapter()
-                da.SelectCommand = cmd
-                da.Fill(dt)
-            End Using
-            Return dt
         Finally
             cnClose()
         End Try

@@ -15,7 +15,7 @@ Public Class dInstructingAuthority
         Try
             Dim cmd As DbCommand = GetDataCommand(dbHelper.GetSelectQuery(TableName) & " WHERE Code=@Code")
             cmd.Parameters.Add(GetDBParameter(cmd, "@Code", System.Data.DbType.Int16, pCode))
-            Return OpenCommandTable(cmd)
+            Return OpenCommandTable(cmd, TableName)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
@@ -52,7 +52,7 @@ Public Class dInstructingAuthority
             Dim cmd As DbCommand = GetDataCommand("SELECT * FROM BlackListedCustomers WHERE InstructingAuthority=@InstrAutho AND " & _
                                                   GetIsNullForSQL() & "(Status,0)<>9 ORDER BY FirstName")
             cmd.Parameters.Add(GetDBParameter(cmd, "@InstrAutho", System.Data.DbType.Int16, pInstrAuthoId))
-            Return OpenCommandTable(cmd)
+            Return OpenCommandTable(cmd, TableName)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetBlackListedCutomers", gModuleName)
         End Try
@@ -76,23 +76,6 @@ Public Class dInstructingAuthority
             Return ExecuteCommand(cmd, True) > 0
         Catch ex As Exception
             Throw LANVOVEXError(ex, "DeleteInstrAuthority", gModuleName)
-        End Try
-    End Function
-
-    ''' <summary>
-    ''' Runs a parameterised select on the instance connection and closes it. The adapter fills
-    ''' the table the way OpenDataTable does, so the rows can be saved back with UpdateDataTable.
-    ''' </summary>
-    Private Function OpenCommandTable(ByVal cmd As DbCommand) As DataTable
-        Dim dt As New DataTable(TableName)
-        Try
-            Using da As DbDataAdapter = DbProviderFactories.GetFactory(cmd.Connection).CreateDataAdapter()
-                da.SelectCommand = cmd
-                da.Fill(dt)
-            End Using
-            Return dt
-        Finally
-            cnClose()
         End Try
     End Function
 

@@ -15,7 +15,7 @@ Public Class dInstrumentFavouring
         Try
             Dim cmd As DbCommand = GetDataCommand(dbHelper.GetSelectQuery(TableName) & " WHERE Auto=@Auto")
             cmd.Parameters.Add(GetDBParameter(cmd, "@Auto", System.Data.DbType.Int32, intAuto))
-            Return OpenCommandTable(cmd)
+            Return OpenCommandTable(cmd, TableName)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
@@ -47,26 +47,9 @@ Public Class dInstrumentFavouring
                                                   GetIsNullForSQL() & "(Status,0)<>@Deleted ORDER BY Favouring")
             cmd.Parameters.Add(GetDBParameter(cmd, "@BranchCode", System.Data.DbType.Int32, BranchCode))
             cmd.Parameters.Add(GetDBParameter(cmd, "@Deleted", System.Data.DbType.Int32, CInt(enumStatus.statusDeleted)))
-            Return OpenCommandTable(cmd)
+            Return OpenCommandTable(cmd, TableName)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetList", gModuleName)
-        End Try
-    End Function
-
-    ''' <summary>
-    ''' Runs a parameterised select on the instance connection and closes it. The adapter fills
-    ''' the table the way OpenDataTable does, so the rows can be saved back with UpdateDataTable.
-    ''' </summary>
-    Private Function OpenCommandTable(ByVal cmd As DbCommand) As DataTable
-        Dim dt As New DataTable(TableName)
-        Try
-            Using da As DbDataAdapter = DbProviderFactories.GetFactory(cmd.Connection).CreateDataAdapter()
-                da.SelectCommand = cmd
-                da.Fill(dt)
-            End Using
-            Return dt
-        Finally
-            cnClose()
         End Try
     End Function
 

@@ -23,7 +23,7 @@ Public Class dZones
             Else
                 cmd = GetDataCommand(CStr(sQuery))
             End If
-            Return OpenCommandTable(cmd)
+            Return OpenCommandTable(cmd, TableName)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
@@ -51,21 +51,6 @@ Public Class dZones
             Return OpenDataTable("SELECT Code, LTRIM(RTRIM(Name)) AS Name FROM Zones ORDER BY Name", TableName)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetList", gModuleName, True)
-        End Try
-    End Function
-
-    ''' <summary>Fills a table from a parameterised select and closes the connection.</summary>
-    Private Function OpenCommandTable(ByVal cmd As DbCommand) As DataTable
-        Dim dt As New DataTable(TableName)
-        Try
-            Using da As DbDataAdapter = DbProviderFactories.GetFactory(cmd.Connection).CreateDataAdapter()
-                da.SelectCommand = cmd
-                da.Fill(dt)
-            End Using
-            Return dt
-        Finally
-            cmd.Dispose()
-            cnClose()
         End Try
     End Function
 
