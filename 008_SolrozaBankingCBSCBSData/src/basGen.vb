@@ -13,25 +13,6 @@ Public Module basGen
     ''' </summary>
     Public Const TransactionTimeOut As Short = 600
 
-    ''' <summary>
-    ''' The database type from the DBTYPE setting, read as DataCommon reads it: MSSQL, MYSQL, ORACLE or DB2;
-    ''' missing or any other value gives SQL Server.
-    ''' </summary>
-    Public ReadOnly Property DataBaseName() As DataBaseTypeEnum
-        Get
-            Select Case UCase(ConfigurationManager.AppSettings("DBTYPE") & "")
-                Case "MYSQL"
-                    Return DataBaseTypeEnum.MYSQL
-                Case "ORACLE"
-                    Return DataBaseTypeEnum.ORACLE
-                Case "DB2"
-                    Return DataBaseTypeEnum.DB2
-                Case Else
-                    Return DataBaseTypeEnum.SQLSERVER
-            End Select
-        End Get
-    End Property
-
     Public Function LANVOVEXError(ByVal ex As Exception, ByVal pSource As String, ByVal pClassName As String, Optional ByVal pWriteLog As Boolean = True) As Exception
         If IsNothing(ex) Then Return Nothing
         Dim pErrMsg As String = ""

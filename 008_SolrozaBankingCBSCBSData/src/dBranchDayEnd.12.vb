@@ -213,7 +213,7 @@ Partial Public Class dBranchDayEnd : Inherits DataCommon
             End If
 
             ' Now Update the closing with GL level..balances of PL accounts completely..
-            If DataBaseName = DataBaseTypeEnum.ORACLE Then
+            If DBType = DataBaseTypeEnum.ORACLE Then
                 ' Closing balance is opening plus the sum of matching amounts with CrDr 1 to 3,
                 ' minus the sum with CrDr 4 to 6. Only authorised rows with Status 0, Type 1 to
                 ' 25, a non-zero amount and a FriTransIndicator below 2 count. For example,

@@ -115,7 +115,7 @@ Partial Public Class dBranchDayEnd
             cSqlstr = "update " & tmpbranchglpl & " set closingbalance = openingbalance"
             i = ExecuteQuery(cSqlstr, False, 180)
 
-            If DataBaseName = EnumClass.DataBaseTypeEnum.Oracle Then
+            If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                 ' Net movement is the sum of crdr 1 to 3 minus the sum of crdr 4 to 6, using only
                 ' status 0, authorised 1, type 1 to 25, non-zero amounts and fritransindicator
                 ' below 2 (null counts as 0). For example, opening 500 with 200 of crdr 1-3 and 50

@@ -34,7 +34,7 @@ Public Class dUsers
                 Find = False
                 Exit Function
             End If
-            If (basGen.DataBaseName = DataBaseTypeEnum.SQLServer) Then
+            If (DBType = DataBaseTypeEnum.SQLServer) Then
                 sSQL = "Select Code, alphacode from Users where Alphacode = '" & SqlText(UserAlpha) & "'"
             Else
                 sSQL = "Select Code, alphacode from Users where Upper(Alphacode) = '" & SqlText(UCase(UserAlpha)) & "'"
@@ -159,7 +159,7 @@ Public Class dUsers
 
         Try
 
-            If (basGen.DataBaseName = DataBaseTypeEnum.SQLServer) Then
+            If (DBType = DataBaseTypeEnum.SQLServer) Then
                 If Name = "" Then
                     If Branch = 0 Then
                         sSQL = "select Code,Name from Users where indicator<>99 order by branchcode,code"
@@ -174,7 +174,7 @@ Public Class dUsers
                         sSQL = " select Code, Name from Users where indicator<>99" & " and Name like '" & SqlText(Name) & "%' and Branchcode=" & Branch & " Order By Code"
                     End If
                 End If
-            ElseIf basGen.DataBaseName = DataBaseTypeEnum.Oracle Then
+            ElseIf DBType = DataBaseTypeEnum.Oracle Then
                 If Name = "" Then
                     If Branch = 0 Then
                         sSQL = "select rtrim(Code) as Code, rtrim(Name) as Name  from Users Order by branchcode,code"
