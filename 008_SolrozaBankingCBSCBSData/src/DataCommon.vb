@@ -793,6 +793,39 @@ Partial Public Class DataCommon
             cnClose()
         End Try
     End Function
+    ''' <summary>
+    ''' Runs sql with the values bound in order to @p0, @p1, ... and returns the rows. Columns are
+    ''' left writable, since callers fill computed columns row by row.
+    ''' </summary>
+    Protected Function OpenParamTable(ByVal pTableName As String, ByVal sql As String, ByVal ParamArray pValues() As Object) As DataTable
+        Dim dt As New DataTable(pTableName)
+        Dim cmd As Common.DbCommand = Nothing
+        Try
+            cmd = GetDataCommand(sql)
+            AddParams(cmd, pValues)
+            Using rd As Common.DbDataReader = cmd.ExecuteReader()
+                dt.Load(rd)
+            End Using
+            For Each col As DataColumn In dt.Columns
+                col.ReadOnly = False
+            Next
+            Return dt
+        Finally
+            If cmd IsNot Nothing Then cmd.Dispose()
+            cnClose()
+        End Try
+    End Function
+
+    ''' <summary>Binds the values in order to @p0, @p1, ...; Nothing goes in as DBNull.</summary>
+    Protected Sub AddParams(ByVal cmd As Common.DbCommand, ByVal pValues() As Object)
+        For i As Integer = 0 To pValues.Length - 1
+            Dim prm As Common.DbParameter = cmd.CreateParameter()
+            prm.ParameterName = "@p" & i
+            prm.Value = If(pValues(i), DBNull.Value)
+            cmd.Parameters.Add(prm)
+        Next
+    End Sub
+
     Public Function OpenDataTable(ByVal strSQL As String, ByRef dtTable As DataTable, Optional ByVal TableName As String = "", Optional ByVal pCloseConn As Boolean = True) As DataTable
         Dim objDA As Common.DbDataAdapter
         Try

@@ -526,29 +526,6 @@ Partial Public Class dDailytransactions
 
 #Region "Members called from the business layer (bDailyTransactions, uDailyTransactions, uCleringTransactions)"
 
-    ''' <summary>
-    ''' Runs sql with the values bound in order to @p0, @p1, ... and returns the rows. Columns are
-    ''' left writable, since callers fill computed columns such as cmexch row by row.
-    ''' </summary>
-    Private Function OpenParamTable(ByVal sql As String, ByVal ParamArray pValues() As Object) As DataTable
-        Dim dt As New DataTable(TableName)
-        Dim cmd As DbCommand = Nothing
-        Try
-            cmd = GetDataCommand(sql)
-            AddParams(cmd, pValues)
-            Using rd As DbDataReader = cmd.ExecuteReader()
-                dt.Load(rd)
-            End Using
-            For Each col As DataColumn In dt.Columns
-                col.ReadOnly = False
-            Next
-            Return dt
-        Finally
-            If cmd IsNot Nothing Then cmd.Dispose()
-            cnClose()
-        End Try
-    End Function
-
     ''' <summary>Runs an update with the values bound in order to @p0, @p1, ... and returns the rows changed.</summary>
     Private Function ExecuteParamQuery(ByVal sql As String, ByVal ParamArray pValues() As Object) As Integer
         Dim cmd As DbCommand = Nothing
@@ -561,15 +538,6 @@ Partial Public Class dDailytransactions
             cnClose()
         End Try
     End Function
-
-    Private Sub AddParams(ByVal cmd As DbCommand, ByVal pValues() As Object)
-        For i As Integer = 0 To pValues.Length - 1
-            Dim prm As DbParameter = cmd.CreateParameter()
-            prm.ParameterName = "@p" & i
-            prm.Value = If(pValues(i), DBNull.Value)
-            cmd.Parameters.Add(prm)
-        Next
-    End Sub
 
     ''' <summary>
     ''' Posts pAmount to the account's balance the way the insert procedure does on passing:
@@ -585,7 +553,7 @@ Partial Public Class dDailytransactions
 
             Dim glAcno As Double = 0
             Dim acType As Integer = 0
-            Dim dt As DataTable = OpenParamTable("select a.actype, " & GetIsNullForSQL() & "(a1.glaccountnumber,0) as glacno from accounts a, accounttype a1" &
+            Dim dt As DataTable = OpenParamTable(TableName, "select a.actype, " & GetIsNullForSQL() & "(a1.glaccountnumber,0) as glacno from accounts a, accounttype a1" &
                                                  " where a.acno=@p0 and a.actype=a1.code and a.currencycode=a1.currencycode", pAcNo)
             If dt.Rows.Count > 0 Then
                 acType = Val(dt.Rows(0)("actype") & "")
@@ -635,7 +603,7 @@ Partial Public Class dDailytransactions
     ''' </summary>
     Public Function GetTrnLstForTransferByScroll(ByVal lgScrollId As Integer, ByVal lgBranchId As Integer, Optional ByVal Deletion_ID As Short = 0) As DataTable
         Try
-            Return OpenParamTable("select d.*, 0.0 as cmexch, 0.0 as commission, 0.0 as serviceTax, 0.0 as LockerPenal, 0.0 as MOFCrDiffAmt, 0.0 as MOFDrDiffAmt" &
+            Return OpenParamTable(TableName, "select d.*, 0.0 as cmexch, 0.0 as commission, 0.0 as serviceTax, 0.0 as LockerPenal, 0.0 as MOFCrDiffAmt, 0.0 as MOFDrDiffAmt" &
                                   " from dailytransactions d where d.scrollid=@p0 and d.transactioncode=@p1 and " & GetIsNullForSQL() & "(d.status,0)=@p2 order by d.auto",
                                   lgScrollId, lgBranchId, Deletion_ID)
         Catch ex As Exception
@@ -649,7 +617,7 @@ Partial Public Class dDailytransactions
     ''' </summary>
     Public Function GetTransListByTransferScrollID(ByVal pBranchCode As Integer, ByVal pScrollID As Integer, ByVal pTrnDate As Object, ByVal pWorkingDate As Object) As DataTable
         Try
-            Return OpenParamTable("select d.*, 0.0 as cmexch from dailytransactions d where d.scrollid=@p0 and d.transactioncode=@p1 and d.trndate=@p2 and " &
+            Return OpenParamTable(TableName, "select d.*, 0.0 as cmexch from dailytransactions d where d.scrollid=@p0 and d.transactioncode=@p1 and d.trndate=@p2 and " &
                                   GetIsNullForSQL() & "(d.status,0)=0 order by d.auto", pScrollID, pBranchCode, CDate(pTrnDate))
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetTransListByTransferScrollID", g_modName, True)
@@ -676,7 +644,7 @@ Partial Public Class dDailytransactions
     ''' <summary>True when the token is held by a live, not yet authorised voucher of the branch.</summary>
     Public Function IsTokenInTrn(ByVal pTokenID As String, ByVal pBranchCode As Integer) As Boolean
         Try
-            Return OpenParamTable("select auto from dailytransactions where tokenid=@p0 and branchcode=@p1 and " & GetIsNullForSQL() & "(status,0)=0 and " &
+            Return OpenParamTable(TableName, "select auto from dailytransactions where tokenid=@p0 and branchcode=@p1 and " & GetIsNullForSQL() & "(status,0)=0 and " &
                                   GetIsNullForSQL() & "(authorised,0)=0", pTokenID, pBranchCode).Rows.Count > 0
         Catch ex As Exception
             Throw LANVOVEXError(ex, "IsTokenInTrn", g_modName, True)
@@ -689,7 +657,7 @@ Partial Public Class dDailytransactions
     ''' </summary>
     Public Function CheckDDPaidInUnAuthorisedLst(ByVal lgRemitBr As Integer, ByVal sInstrAlpha As String, ByVal lgInstrNo As Integer) As Boolean
         Try
-            Return OpenParamTable("select d.auto from dailytransactions d, trnremitdetails r where r.auto=d.auto and r.branchcode=d.branchcode and r.trndate=d.trndate" &
+            Return OpenParamTable(TableName, "select d.auto from dailytransactions d, trnremitdetails r where r.auto=d.auto and r.branchcode=d.branchcode and r.trndate=d.trndate" &
                                   " and r.rembranchcode=@p0 and r.instrumentalpha=@p1 and r.instrumentnumber=@p2 and d.crdr>3 and " &
                                   GetIsNullForSQL() & "(d.status,0)=0 and " & GetIsNullForSQL() & "(d.authorised,0)=0", lgRemitBr, sInstrAlpha, lgInstrNo).Rows.Count > 0
         Catch ex As Exception
@@ -726,7 +694,7 @@ Partial Public Class dDailytransactions
 
     Private Function SumRemitAmount(ByVal pSubTrCode As String, ByVal pIssPayInd As Short, ByVal pRemBranch As Integer) As Decimal
         Dim dt As DataTable
-        dt = OpenParamTable("select sum(d.amount) from dailytransactions d, trnremitdetails r where r.auto=d.auto and r.branchcode=d.branchcode and r.trndate=d.trndate" &
+        dt = OpenParamTable(TableName, "select sum(d.amount) from dailytransactions d, trnremitdetails r where r.auto=d.auto and r.branchcode=d.branchcode and r.trndate=d.trndate" &
                             " and r.rembranchcode=@p0 and upper(r.subtrcode)=@p1 and d.crdr" & IIf(pIssPayInd = 1, "<=3", ">3") & " and " &
                             GetIsNullForSQL() & "(d.status,0)=0", pRemBranch, pSubTrCode)
         If dt.Rows.Count = 0 OrElse IsDBNull(dt.Rows(0)(0)) Then Return 0
@@ -748,7 +716,7 @@ Partial Public Class dDailytransactions
             If pAutoNo > 0 Then sSql = sSql & " and auto=@p2"
             If blnUnAutho Then sSql = sSql & " and " & GetIsNullForSQL() & "(authorised,0)=0"
             If intOpr > 0 Then sSql = sSql & " and operator=@p3"
-            Return OpenParamTable(sSql & " order by auto", lgBranchId, pCurrencyCode, pAutoNo, intOpr)
+            Return OpenParamTable(TableName, sSql & " order by auto", lgBranchId, pCurrencyCode, pAutoNo, intOpr)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetListForDenominationEntry", g_modName, True)
         End Try

@@ -292,7 +292,7 @@ Partial Public Class dPRTProcess
     ' new first-slab rate.
     Public Function GetCreditGradeRateChange(ByVal BrCode As Short, ByVal mFromAcno As Double, ByVal mToAcno As Double, ByVal mFromDate As Date, ByVal mToDate As Date) As DataTable
         Try
-            Return OpenParamTable(LetterAddress & ", ac.CreditGrade, i.RateType, i.StartingDate, i.Rate1" &
+            Return OpenParamTable(TableName, LetterAddress & ", ac.CreditGrade, i.RateType, i.StartingDate, i.Rate1" &
                 " from accounts a, customer c, accountcodes ac, IntRateMaster i" &
                 " where a.customernumber = c.code and ac.acno = a.acno and i.acno = a.acno and a.branchcode = @p0" &
                 " and a.acno between @p1 and @p2 and i.startingdate between @p3 and @p4 and " & GetIsNullForSQL() & "(a.status,0) <> 9" &
@@ -306,7 +306,7 @@ Partial Public Class dPRTProcess
     ' range, one row per nominee.
     Public Function GetNominees(ByVal BrCode As Short, ByVal mFromAcno As Double, ByVal mToAcno As Double, ByVal mFromDate As Date, ByVal mToDate As Date) As DataTable
         Try
-            Return OpenParamTable(LetterAddress & ", a.openingdate, n.nomineeno, n.name as NomineeName, n.birthdate as NomineeBirthDate" &
+            Return OpenParamTable(TableName, LetterAddress & ", a.openingdate, n.nomineeno, n.name as NomineeName, n.birthdate as NomineeBirthDate" &
                 " from accounts a, customer c, nominees n" &
                 " where a.customernumber = c.code and n.acno = a.acno and a.branchcode = @p0" &
                 " and a.acno between @p1 and @p2 and a.openingdate between @p3 and @p4 and " & GetIsNullForSQL() & "(a.status,0) <> 9" &
@@ -320,7 +320,7 @@ Partial Public Class dPRTProcess
     ' with auction dates in the range, not cancelled (status 9), for the intimation to customers.
     Public Function GetGoldAuctionIntiToCust(ByVal BrCode As Short, ByVal mFromAcno As Double, ByVal mToAcno As Double, ByVal mFromDate As Date, ByVal mToDate As Date) As DataTable
         Try
-            Return OpenParamTable(LetterAddress & ", sa.autono, sa.AuctionDate, sa.OutstandingBalance, sa.LoanAmount, sa.SecurityValue" &
+            Return OpenParamTable(TableName, LetterAddress & ", sa.autono, sa.AuctionDate, sa.OutstandingBalance, sa.LoanAmount, sa.SecurityValue" &
                 " from SecurityAuctionMst sa, accounts a, customer c" &
                 " where sa.acno = a.acno and a.customernumber = c.code and sa.branchcode = @p0" &
                 " and sa.acno between @p1 and @p2 and sa.AuctionDate between @p3 and @p4 and " & GetIsNullForSQL() & "(sa.status,0) <> 9" &
@@ -334,34 +334,13 @@ Partial Public Class dPRTProcess
     ' reason, with the reason text.
     Public Function GetListForSubMemberReturn(ByVal pDate As Date, ByVal pDestSortCode As String) As DataTable
         Try
-            Return OpenParamTable("select e.*, r.Descr as ReasonDescr from ecsrbifiledtl e left outer join ECSReturnReason r on e.reason = r.code" &
+            Return OpenParamTable(TableName, "select e.*, r.Descr as ReasonDescr from ecsrbifiledtl e left outer join ECSReturnReason r on e.reason = r.code" &
                 " where e.ECSTransDate = @p0 and e.DestSortCode = @p1 and " & GetIsNullForSQL() & "(e.reason,0) <> 0 order by e.DestAcno", pDate, pDestSortCode)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetListForSubMemberReturn", gModuleName, True)
         End Try
     End Function
 
-    ' Runs a query with the values bound in order to @p0, @p1, ...
-    Private Function OpenParamTable(ByVal sql As String, ByVal ParamArray pValues() As Object) As DataTable
-        Dim dt As New DataTable(TableName)
-        Dim cmd As Common.DbCommand = Nothing
-        Try
-            cmd = GetDataCommand(sql)
-            For i As Integer = 0 To pValues.Length - 1
-                Dim prm As Common.DbParameter = cmd.CreateParameter()
-                prm.ParameterName = "@p" & i
-                prm.Value = If(pValues(i), DBNull.Value)
-                cmd.Parameters.Add(prm)
-            Next
-            Using rd As Common.DbDataReader = cmd.ExecuteReader()
-                dt.Load(rd)
-            End Using
-            Return dt
-        Finally
-            If cmd IsNot Nothing Then cmd.Dispose()
-            cnClose()
-        End Try
-    End Function
 #End Region
 
 End Class
