@@ -423,10 +423,6 @@ Public Class EnumClass
         AuthTransactionCreated
     End Enum
 
-    Public Enum AuthEnum
-        Authorised
-    End Enum
-
     Public Enum AuthoEnum
         PassEntry
         RejectEntry
@@ -669,21 +665,7 @@ Public Class EnumClass
         Reject
     End Enum
 
-    Public Enum AuthorisationEnum
-        Authorised
-        UnAuthorised
-        Un_Authorised
-        NotAuthorised
-    End Enum
-
-    Public Enum AuthorisationFlag
-        eNotAuthorised
-        eAuthorised
-    End Enum
-
     Public Enum AuthorisationStatusEnum
-        UnAuthorised
-        Authorised
         AuthorisationComplete
         AuthorisationRejected
     End Enum
@@ -692,26 +674,14 @@ Public Class EnumClass
         Authorised
     End Enum
 
-    Public Enum Authorised
-        [True]
-        No
-        Yes
-    End Enum
-
     Public Enum AuthorisedEnum
-        UnAuthorised
-        Authorised
-        UNAUTHORISED_MODIFIED
-        yes
-        Edit
+        UnAuthorised = 0
+        Authorised = 1
+        UNAUTHORISED_MODIFIED = 2
     End Enum
 
     Public Enum AuthorisedStatusEnum
         enuNoAuthorisation
-    End Enum
-
-    Public Enum AuthorisedTransEnum
-        YesTransaction
     End Enum
 
     Public Enum AuthoriseStatusEnum
@@ -3513,14 +3483,6 @@ Public Class EnumClass
         FromDayMonthYear
     End Enum
 
-    Public Enum IsAuthorised
-        Yes
-    End Enum
-
-    Public Enum IsAuthorisedFlag
-        IsAuthorised
-    End Enum
-
     Public Enum IsBlackListed
         Marked
         Active
@@ -5184,29 +5146,9 @@ Public Class EnumClass
         mtdeleted
     End Enum
 
-    Public Enum SystemGenerated
-        [True]
-        Yes
-        SystemGenerated
-        None
-    End Enum
-
     Public Enum SystemGeneratedEnum
-        Yes
-        System
-        SystemGenerated
-    End Enum
-
-    Public Enum SystemGeneratedTypesEnum
-        NotGenerated
-    End Enum
-
-    Public Enum SystemGenerationEnum
-        SysGen_Actual
-    End Enum
-
-    Public Enum SystemGeneretedEnum
-        System_Generated
+        NotGenerated = 0
+        SystemGenerated = 1
     End Enum
 
     Public Enum TableNumberEnum
@@ -5288,14 +5230,6 @@ Public Class EnumClass
     Public Enum TransactionAllowTypeEnum
         gCashAllowed
         gTransferAllowed
-    End Enum
-
-    Public Enum TransactionAuthorisedEnum
-        AUTHORISED
-    End Enum
-
-    Public Enum TransactionAuthorisedStatusEnum
-        TransactionAuthorised
     End Enum
 
     Public Enum TransactionAuthoriseEnum
@@ -5748,15 +5682,6 @@ Public Class EnumClass
         Commission
     End Enum
 
-    Public Enum TransauthEnum
-        Authorise
-        TRANSACTION_AUTHORISED
-    End Enum
-
-    Public Enum TransAuthStatusEnum
-        Authorised
-    End Enum
-
     Public Enum TransCodeEnum
         LoanODCharge
     End Enum
@@ -6105,10 +6030,6 @@ Public Class EnumClass
         UnAuthorisedStatus
     End Enum
 
-    Public Enum TransSystemGeneratedEnum
-        System
-    End Enum
-
     Public Enum TranStatusEnum
         PayOrder
         Cleared
@@ -6138,10 +6059,6 @@ Public Class EnumClass
         Intrabranch
         Delayed
         Transfer
-    End Enum
-
-    Public Enum TrnAuthorisedEnum
-        Authorised
     End Enum
 
     Public Enum TrnFDOptionEnum
@@ -6188,10 +6105,6 @@ Public Class EnumClass
 
     Public Enum TrnFDPayRecModeEnum
         Cheque
-    End Enum
-
-    Public Enum TRNGENERATEDEnum
-        SYSTEM_GENERATED
     End Enum
 
     Public Enum TrnTypeCashEnum
@@ -7662,11 +7575,6 @@ Public Class EnumClass
     Public Enum AccountTrnTypeEnum
         Accumulated
         Interest
-    End Enum
-
-    Public Enum EnumAuthorise
-        Authorised
-        NotAuthorised
     End Enum
 
     Public Enum EnumAcInfo

@@ -746,8 +746,8 @@ Partial Public Class BusinessCommon
                                 .AuthorisationNode = pobjDaily.EntryNode
                                 .EntryNode = pobjDaily.EntryNode
                                 .Supervisor = intOprId
-                                .SystemGenerated = EnumClass.SystemGenerated.True
-                                .Authorised = EnumClass.Authorised.True
+                                .SystemGenerated = EnumClass.SystemGeneratedEnum.SystemGenerated
+                                .Authorised = EnumClass.AuthorisedEnum.Authorised
                                 .TrnProcessType = EnumClass.TransProcessEnum.SystemGenEOD
                                 .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                 .CurrencyCode = pobjDaily.CurrencyCode
@@ -756,8 +756,8 @@ Partial Public Class BusinessCommon
                                 .TrnType = EnumClass.TransactionTypeEnum.Contra
                                 .Particulars = "Loan Rebate to AcNo " & pobjDaily.AcNo
                                 .VoucherType = EnumClass.VoucherTypesEnum.VchTransferDeduction
-                                .SystemGenerated = EnumClass.SystemGenerated.True
-                                .Authorised = EnumClass.Authorised.True
+                                .SystemGenerated = EnumClass.SystemGeneratedEnum.SystemGenerated
+                                .Authorised = EnumClass.AuthorisedEnum.Authorised
                                 .TrnProcessType = EnumClass.TransProcessEnum.SystemGenEOD
                                 .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                             End With

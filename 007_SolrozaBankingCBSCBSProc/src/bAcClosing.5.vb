@@ -174,7 +174,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                 .AcNo = dblAcno
                 ' The TDS entry is saved unauthorised and marked as coming from interest apply,
                 ' dated at CloseDate for both provision and transaction.
-                .Authorised = AuthorisationEnum.NotAuthorised
+                .Authorised = AuthorisedEnum.UnAuthorised
                 .BranchCode = bAccount.BranchCode
                 .CustNo = bAccount.CustomerNumber
                 ' The clear balance at closing is recorded as the deposit amount, and

@@ -174,8 +174,8 @@ Partial Public Class bBillsCommon
                     .ChequeDate = pChequeDate
                 End If
                 If pIsSysGenrated = True Then
-                    .SystemGenerated = EnumClass.SystemGeneratedEnum.Yes
-                    .DenominationFlag = EnumClass.SystemGeneratedEnum.Yes
+                    .SystemGenerated = EnumClass.SystemGeneratedEnum.SystemGenerated
+                    .DenominationFlag = EnumClass.SystemGeneratedEnum.SystemGenerated
                 End If
                 ' A cheque date that is Nothing, DBNull, not a date or blank falls back to the
                 ' posting date.
@@ -206,7 +206,7 @@ ChqDateNotBlank:
                         ' The loan entry is written unauthorised as a user process, overriding
                         ' pAuthorised and the system process set above. It is then authorised
                         ' through PassTrn together with the split.
-                        .Authorised = EnumClass.AuthorisationStatusEnum.UnAuthorised
+                        .Authorised = EnumClass.AuthorisedEnum.UnAuthorised
                         .TrnProcessType = EnumClass.TransProcessEnum.UserProcess
                         .InsertUpdateRecord(EnumClass.DataUpdateEnum.OverWrite)
 

@@ -768,7 +768,7 @@ Public Class bBlackListedCustomers
             End If
 
             Supervisor = iSpr
-            Authorised = EnumClass.IsAuthorised.Yes
+            Authorised = EnumClass.AuthorisedEnum.Authorised
             If intPassReject = EnumClass.TransactionPassRejectEnum.Reject Then
                 Status = EnumClass.IsCustActive.Deleted
             End If

@@ -528,7 +528,7 @@ Public Class bBranchDayEnd
                 ' Both legs are inserted already authorised, with the operator recorded as its own
                 ' supervisor and one terminal as both entry and authorisation node.
                 .Status = TransStatusEnum.Authorised
-                .Authorised = TransAuthEnum.Authorise
+                .Authorised = AuthorisedEnum.Authorised
                 .TrnProcessType = TransProcessEnum.Others
                 .VoucherType = VoucherTypesEnum.Cash_Voucher
                 .VoucherTakenFrom = ModuleTypesEnum.DayEnd_PL_Init_HO_Branch
@@ -578,7 +578,7 @@ Public Class bBranchDayEnd
                 .EntryNode = pTerminalId
                 .AuthorisationNode = pTerminalId
                 .Status = TransStatusEnum.Authorised
-                .Authorised = TransAuthEnum.Authorise
+                .Authorised = AuthorisedEnum.Authorised
                 .TrnProcessType = TransProcessEnum.Others
                 .VoucherType = VoucherTypesEnum.Cash_Voucher
                 .VoucherTakenFrom = ModuleTypesEnum.DayEnd_Draft_GL_Init_HO_Branch

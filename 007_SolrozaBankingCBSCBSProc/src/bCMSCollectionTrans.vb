@@ -1019,7 +1019,7 @@ Public Class bCMSCollectionTrans
                         .VoucherType = VoucherTypesEnum.Saving
                         .TrnProcessType = TransProcessEnum.CashierMovement
                         .DepositNumber = 0
-                        .SystemGenerated = TransSystemGeneratedEnum.System
+                        .SystemGenerated = SystemGeneratedEnum.SystemGenerated
 
                         If R("ReceiptPrint") = True Then .PrintAdvice = TransPrintAdviceEnum.Printed Else .PrintAdvice = TransPrintAdviceEnum.NotPrinted
 
@@ -1189,7 +1189,7 @@ Public Class bCMSCollectionTrans
                         .VoucherType = VoucherTypesEnum.Saving
                         .TrnProcessType = TransProcessEnum.CashierMovement
                         .DepositNumber = 0
-                        .SystemGenerated = TransSystemGeneratedEnum.System
+                        .SystemGenerated = SystemGeneratedEnum.SystemGenerated
 
                         If R("ReceiptPrint") = True Then .PrintAdvice = TransPrintAdviceEnum.Printed Else .PrintAdvice = TransPrintAdviceEnum.NotPrinted
 
@@ -1218,7 +1218,7 @@ Public Class bCMSCollectionTrans
                         .VoucherType = VoucherTypesEnum.Saving
                         .TrnProcessType = TransProcessEnum.CashierMovement
                         .DepositNumber = 0
-                        .SystemGenerated = TransSystemGeneratedEnum.System
+                        .SystemGenerated = SystemGeneratedEnum.SystemGenerated
                         If R("ReceiptPrint") = True Then .PrintAdvice = TransPrintAdviceEnum.Printed Else .PrintAdvice = TransPrintAdviceEnum.NotPrinted
 
                         If R("CRDR") = 6 Then

@@ -159,7 +159,7 @@ Partial Public Class bCashierTransactions
 					End If
 
 					If OptionId = eReceiptPayment.IntraTellerPayment Or OptionId = eReceiptPayment.IntraTellerReceipt Then
-						Authorised = AuthorisationStatusEnum.Authorised
+						Authorised = AuthorisedEnum.Authorised
 						blnCanUpdate = GenerateTellerToTellerThru_SP()
 						objDCashSP = Nothing
 						GoTo CashDepoEntry
@@ -179,7 +179,7 @@ Partial Public Class bCashierTransactions
 					End If
 
 					If MyDailyTrn.VoucherType = VoucherTypesEnum.Cash_Debit_Voucher Or (MyDailyTrn.VoucherType = VoucherTypesEnum.MOF_Debit_Voucher And OptionId = eReceiptPayment.AcToAcReceipt) Or (MyDailyTrn.VoucherType = VoucherTypesEnum.MOF_Clg_Debit_Voucher And OptionId = eReceiptPayment.AcToAcReceipt) Or (MyDailyTrn.VoucherType = VoucherTypesEnum.Chest_Clearing_Deposit_Voucher And OptionId = eReceiptPayment.AcToAcReceipt) Then
-						Authorised = AuthorisationStatusEnum.Authorised
+						Authorised = AuthorisedEnum.Authorised
 						blnCanUpdate = GenerateTransEntries_SP()
 						objDCashSP = Nothing
 						MyDailyTrn.TrnAuto = DailyAuto
@@ -212,16 +212,16 @@ TranEntry:
 
 				' -----------------------------------
 				If (OptionId = eReceiptPayment.AckPayment AndAlso New Solroza.Banking.CBS.CBSData.dBankParameters().IsTellerGlEntryReq = False) And TellerToTellerAckReq() Then
-					Authorised = AuthorisationStatusEnum.Authorised       ' Autho at the time of trn entry
+					Authorised = AuthorisedEnum.Authorised       ' Autho at the time of trn entry
 				ElseIf (GetBankNature() = BankNatureEnum.Non_Scheduled_UCB OrElse GetBankNature() = BankNatureEnum.Multi_State_HO OrElse GetBankNature() = BankNatureEnum.Single_State_HO OrElse GetBankNature() = BankNatureEnum.Single_State_HO_Cooperative OrElse TellerToTellerAckReq()) And (OptionId = eReceiptPayment.AckPayment Or OptionId = eReceiptPayment.AckReceipt Or (OptionId = eReceiptPayment.IntraTellerPayment Or OptionId = eReceiptPayment.IntraTellerReceipt) And blnFromTellerToHC) Then
 				ElseIf GetBankNature() = BankNatureEnum.Multi_State_HO_Cooperative AndAlso ((OptionId = eReceiptPayment.IntraTellerPayment Or OptionId = eReceiptPayment.IntraTellerReceipt) And blnFromTellerToHC) Then
 				Else
 					If OptionId = eReceiptPayment.MivinixCashCharges Or OptionId = eReceiptPayment.AckPayment Or OptionId = eReceiptPayment.AckReceipt Or OptionId = eReceiptPayment.DiscAddDDReceipt Or OptionId = eReceiptPayment.SalaryPayment Or (OptionId = eReceiptPayment.IntraTellerPayment Or OptionId = eReceiptPayment.IntraTellerReceipt) Or OptionId = eReceiptPayment.ClgOthBranchPayment Or OptionId = eReceiptPayment.ClgOthBranchReturn Or OptionId = eReceiptPayment.FalseReceipt Then
-						Authorised = AuthorisationStatusEnum.Authorised       ' Autho at the time of trn entry
+						Authorised = AuthorisedEnum.Authorised       ' Autho at the time of trn entry
 					End If
 				End If
 				If MyDailyTrn.VoucherType <> VoucherTypesEnum.Clg_Debit_Voucher_Return AndAlso (OptionId = eReceiptPayment.AcToAcReceipt Or OptionId = eReceiptPayment.AcToAcPayment Or OptionId = eReceiptPayment.AckPayment Or OptionId = eReceiptPayment.AckReceipt Or OptionId = eReceiptPayment.IntraTellerReversalTeller1 Or OptionId = eReceiptPayment.IntraTellerReversalTeller2 Or OptionId = eReceiptPayment.ClgReceiptNew Or OptionId = eReceiptPayment.ClgOthBranchReceiptNew) AndAlso Not DivertForAutho Then
-					Authorised = AuthorisationStatusEnum.Authorised
+					Authorised = AuthorisedEnum.Authorised
 				End If
 			End If
 			' MivinixCashCharges is saved under the matching account-to-account option.

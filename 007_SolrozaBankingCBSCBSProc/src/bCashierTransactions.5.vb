@@ -47,7 +47,7 @@ Partial Public Class bCashierTransactions
                     ' even when the account is later rejected.
                     .MAcName = Trim(LAccounts.Name)
 
-                    If LAccounts.Authorised <> AuthorisationEnum.Authorised Then
+                    If LAccounts.Authorised <> AuthorisedEnum.Authorised Then
                         .MErrorStr &= GetBusinessMessage(BusinessResource.CommonResource, "Msg0146") & "|"
                         'Account is not authorised
                         bResult = False
@@ -242,7 +242,7 @@ Partial Public Class bCashierTransactions
                 .Particulars = "Utility Charges Voucher Against Trans# " & pAuto
                 .VoucherType = VoucherTypesEnum.Others
                 .TrnProcessType = TransProcessEnum.Operational
-                .Authorised = AuthorisationEnum.UnAuthorised
+                .Authorised = AuthorisedEnum.UnAuthorised
                 .DenominationFlag = DenominationFlagEnum.NotMatched
                 .SystemGenerated = YesNoEnum.No
                 .OperatorID = pSpr

@@ -221,7 +221,7 @@ Partial Public Class bClearingTransactions : Inherits BusinessCommon
 
                 ' An authorised entry is taken to be in the account currency at rate 1, so
                 ' CurrencyAmount equals Amount.
-                If mvarAuthorised = AuthorisationStatusEnum.Authorised Then
+                If mvarAuthorised = AuthorisedEnum.Authorised Then
                     mvarCurrencyCode = mAcCurrencyCode
                     mvarCurrencyAmount = mvarAmount
                     mvarCurrencyRate = 1
@@ -263,11 +263,11 @@ Partial Public Class bClearingTransactions : Inherits BusinessCommon
             End If
             'Changes by End User
             If blnPass = True And blnReject = False Then
-                Authorised = AuthorisationStatusEnum.Authorised
+                Authorised = AuthorisedEnum.Authorised
                 AuthorisationTime = Now()
             ElseIf blnReject = True And blnPass = False Then
                 Status = TransactionStatusEnum.Delete
-                Authorised = AuthorisationStatusEnum.Authorised
+                Authorised = AuthorisedEnum.Authorised
                 CorrectionTime = Now()
             End If
 

@@ -391,7 +391,7 @@ Public Class bDailyDepositControl
                 Case GetRecordReasonEnum.GetRecord_CalledByUpdate
                     '---Check whether record is authorized or not
                     '---If it is not authorized then throw an error
-                    If Status = AuthorisationStatusEnum.UnAuthorised Then
+                    If Status = AuthorisedEnum.UnAuthorised Then
                         'this is the case when the record is being approved for theh first time
                     End If
                 ' Approve and Reject are allowed only while the record is AuthorisationPending.
@@ -399,7 +399,7 @@ Public Class bDailyDepositControl
                 Case GetRecordReasonEnum.GetRecord_CalledForApprove, GetRecordReasonEnum.GetRecord_CalledForReject
                     '---Check whether record is already authorized or not
                     '---If it is authorized then do not allow pass reject operation
-                    If Status <> AuthorisationStatusEnum.UnAuthorised Then
+                    If Status <> AuthorisedEnum.UnAuthorised Then
                         ' ErrorStr collects messages separated by "|" and is only ever appended
                         ' to. Messages therefore pile up across calls on the same instance.
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0415") & "|"
@@ -409,7 +409,7 @@ Public Class bDailyDepositControl
                 ' Authorised checks and edits need Status = Authorised. Pending or other records
                 ' are refused with the same message.
                 Case GetRecordReasonEnum.GetRecord_CalledForAuthorisedCheck, GetRecordReasonEnum.GetRecord_CalledForAuthorisedEdit
-                    If Status <> AuthorisationStatusEnum.Authorised Then
+                    If Status <> AuthorisedEnum.Authorised Then
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0415") & "|"
                         GetRecord = False
                         Exit Function
@@ -442,19 +442,19 @@ Public Class bDailyDepositControl
                 Case GetRecordReasonEnum.GetRecord_CalledByUpdate
                     '---Check whether record is authorized or not
                     '---If it is not authorized then throw an error
-                    If Status = AuthorisationStatusEnum.UnAuthorised Then
+                    If Status = AuthorisedEnum.UnAuthorised Then
                         'this is the case when the record is being approved for theh first time
                     End If
                 Case GetRecordReasonEnum.GetRecord_CalledForApprove, GetRecordReasonEnum.GetRecord_CalledForReject
                     '---Check whether record is already authorized or not
                     '---If it is authorized then do not allow pass reject operation
-                    If Status <> AuthorisationStatusEnum.UnAuthorised Then
+                    If Status <> AuthorisedEnum.UnAuthorised Then
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0415") & "|"
                         GetRecordByCurrencyCode = False
                         Exit Function
                     End If
                 Case GetRecordReasonEnum.GetRecord_CalledForAuthorisedCheck, GetRecordReasonEnum.GetRecord_CalledForAuthorisedEdit
-                    If Status <> AuthorisationStatusEnum.Authorised Then
+                    If Status <> AuthorisedEnum.Authorised Then
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0415") & "|"
                         GetRecordByCurrencyCode = False
                         Exit Function
@@ -487,19 +487,19 @@ Public Class bDailyDepositControl
                 Case GetRecordReasonEnum.GetRecord_CalledByUpdate
                     '---Check whether record is authorized or not
                     '---If it is not authorized then throw an error
-                    If Status = AuthorisationStatusEnum.UnAuthorised Then
+                    If Status = AuthorisedEnum.UnAuthorised Then
                         'this is the case when the record is being approved for theh first time
                     End If
                 Case GetRecordReasonEnum.GetRecord_CalledForApprove, GetRecordReasonEnum.GetRecord_CalledForReject
                     '---Check whether record is already authorized or not
                     '---If it is authorized then do not allow pass reject operation
-                    If Status <> AuthorisationStatusEnum.UnAuthorised Then
+                    If Status <> AuthorisedEnum.UnAuthorised Then
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0415") & "|"
                         GetRecordByAccountType = False
                         Exit Function
                     End If
                 Case GetRecordReasonEnum.GetRecord_CalledForAuthorisedCheck, GetRecordReasonEnum.GetRecord_CalledForAuthorisedEdit
-                    If Status <> AuthorisationStatusEnum.Authorised Then
+                    If Status <> AuthorisedEnum.Authorised Then
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0415") & "|"
                         GetRecordByAccountType = False
                         Exit Function

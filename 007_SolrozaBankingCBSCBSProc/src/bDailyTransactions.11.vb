@@ -284,7 +284,7 @@ EndIsValidForOthPay:
                                            ' 7-day maximum from the 10th ends on the 16th.
                                            .EndDate = DateAdd(DateInterval.Day, MaxTODDays - 1, pTrnDate)
 
-                                           .Authorised = AuthorisationEnum.UnAuthorised
+                                           .Authorised = AuthorisedEnum.UnAuthorised
                                            .OperatorID = pOpr
                                            ' The same user is recorded as operator and
                                            ' supervisor. The credit line stays unauthorised for
@@ -323,7 +323,7 @@ EndIsValidForOthPay:
                                            .DocRenewalDate = .RenewalDate
                                            .StockRenewalDate = .RenewalDate
                                            .Status = LimitsStatusEnum.EnumLimit_Pending
-                                           .Authorised = AuthorisationEnum.UnAuthorised
+                                           .Authorised = AuthorisedEnum.UnAuthorised
                                            .MarginPercentage = 0
                                            .Operator_Renamed = pOpr
                                            .Supervisor = pOpr
@@ -335,7 +335,7 @@ EndIsValidForOthPay:
                                            ' later calls.
                                            If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                                If objTrans Is Nothing Then objTrans = New dDailytransactions
-                                               objTrans.InsertSBCATODEntry(pAutoNo, pBranchCode, pTrnDate, pAcno, .LimitNumber, CShort(.CustCreditLineNo), pOpr, pEntryNode, AuthorisationEnum.UnAuthorised, AuthorisationEnum.UnAuthorised)
+                                               objTrans.InsertSBCATODEntry(pAutoNo, pBranchCode, pTrnDate, pAcno, .LimitNumber, CShort(.CustCreditLineNo), pOpr, pEntryNode, AuthorisedEnum.UnAuthorised, AuthorisedEnum.UnAuthorised)
                                            End If
                                        End With
 
@@ -450,7 +450,7 @@ EndIsValidForOthPay:
 
                ' Return alerts apply only to unauthorised Cash process debits on non-joint
                ' accounts.
-               If Not PostOffLine And TrnProcessType = TransProcessEnum.ProcTransCash And Authorised = AuthorisationEnum.UnAuthorised Then
+               If Not PostOffLine And TrnProcessType = TransProcessEnum.ProcTransCash And Authorised = AuthorisedEnum.UnAuthorised Then
                    If AcType <> AccountOperationTypes.JointAcType1Operate And AcType <> AccountOperationTypes.JoinAcType2Operate Then
                        ' The alert depends on the BankShortName app setting, compared
                        ' case-insensitively. Appending "" lets a missing setting compare as empty

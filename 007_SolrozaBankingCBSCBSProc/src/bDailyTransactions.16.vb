@@ -546,7 +546,7 @@ Partial Public Class bDailyTransactions
 
 				' Cheque details for an already authorised, status 0 Modify entry are updated
 				' here, because the authorise branch above does not run for it.
-				If (TrnProcessType = TransProcessEnum.Modify) And (PostOffLine = False) AndAlso (Authorised = AuthorisationEnum.Authorised) _
+				If (TrnProcessType = TransProcessEnum.Modify) And (PostOffLine = False) AndAlso (Authorised = AuthorisedEnum.Authorised) _
 				And (Status = 0) Then
 					UpdateChequeDetails(UpdateMode)
 				End If

@@ -144,7 +144,7 @@ Partial Public Class bDailyTransactions
                     TrnType = EnumClass.TransactionTypesEnum.Other
                     Particulars = String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0368"), dblCrAcno, lgTakeFromAcill)
                     TrnProcessType = EnumClass.TransProcessEnum.CBSGenerated
-                    SystemGenerated = EnumClass.SystemGeneratedEnum.System
+                    SystemGenerated = EnumClass.SystemGeneratedEnum.SystemGenerated
                     VoucherType = EnumClass.VoucherTypesEnum.Transfer
                     VoucherTakenFrom = EnumClass.ModuleTypesEnum.FundsSweeping
                     OperatorID = lgOpr

@@ -270,8 +270,8 @@ Partial Public Class bDailyTransactions
             TrnProcessType = CBS.Enums.EnumClass.TransProcessEnum.AUTHORISATION
             Supervisor = lgSpr
             AuthorisationNode = lgAuthoNode
-            Authorised = CBS.Enums.EnumClass.TransauthEnum.TRANSACTION_AUTHORISED
-            SystemGenerated = CBS.Enums.EnumClass.TRNGENERATEDEnum.SYSTEM_GENERATED
+            Authorised = CBS.Enums.EnumClass.AuthorisedEnum.Authorised
+            SystemGenerated = CBS.Enums.EnumClass.SystemGeneratedEnum.SystemGenerated
 
             ' Codes here follow this method's own numbering: 1 and 4 share the soft and CC flow, 2
             ' is BAI and 3 is HP. Any other value keeps the VoucherType and Particulars already on
@@ -311,8 +311,8 @@ Partial Public Class bDailyTransactions
             VoucherType = CBS.Enums.EnumClass.VoucherTypesEnum.ROI_PRINCIPAL
             CrDr = CBS.Enums.EnumClass.TransactionNatureEnum.DEBIT
             TrnType = CBS.Enums.EnumClass.TransTypeEnum.INTEREST_PAID_AMOUNT
-            Authorised = CBS.Enums.EnumClass.TransauthEnum.TRANSACTION_AUTHORISED
-            SystemGenerated = CBS.Enums.EnumClass.TRNGENERATEDEnum.SYSTEM_GENERATED
+            Authorised = CBS.Enums.EnumClass.AuthorisedEnum.Authorised
+            SystemGenerated = CBS.Enums.EnumClass.SystemGeneratedEnum.SystemGenerated
             TrnProcessType = CBS.Enums.EnumClass.TransProcessEnum.AUTHORISATION
 
 

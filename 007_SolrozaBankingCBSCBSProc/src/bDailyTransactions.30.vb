@@ -28,7 +28,7 @@ Partial Public Class bDailyTransactions
                     ErrorStr = GetBusinessMessage(BusinessResource.TransResource, "Trn0399") & "|"
                 End If
                 With myAccount
-                    If .Authorised <> AuthEnum.Authorised Then
+                    If .Authorised <> AuthorisedEnum.Authorised Then
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0028") & "|"
                         IsValidNewLoanReversalAc = False
                     End If

@@ -46,7 +46,7 @@ Partial Public Class bDailyTransactions
                     ' After GetRecord, this TrnAuto is the one the record now holds. It is saved
                     ' as OthPayCrAuto, alongside OthPayDrAuto set from the deleted transaction.
                     OthPayCrAuto = TrnAuto
-                    Status = AuthorisationStatusEnum.Authorised
+                    Status = AuthorisedEnum.Authorised
                     InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                 Else
                     IsSuccess = False
@@ -68,7 +68,7 @@ Partial Public Class bDailyTransactions
                         ioth = oRows(0)("Auto")
                         iCurrentTrnAuto = TrnAuto
                         If GetRecord(BranchCode, TrnDate, ioth, Nothing, Nothing) Then
-                            Status = AuthorisationStatusEnum.Authorised
+                            Status = AuthorisedEnum.Authorised
                             InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                         End If
                     End If

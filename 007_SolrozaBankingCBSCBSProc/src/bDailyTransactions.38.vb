@@ -417,12 +417,12 @@ Partial Public Class bDailyTransactions
                 mvarTDBatchNumber = pTDBatchNo
                 mvarSystemGenerated = 1
                 mvarStatus = Enums.EnumClass.TransStatusEnum.eTrnStatus_Auth
-                mvarAuthorised = Enums.EnumClass.AuthorisationFlag.eNotAuthorised
+                mvarAuthorised = Enums.EnumClass.AuthorisedEnum.UnAuthorised
                 TrnProcessType = Enums.EnumClass.TransProcessEnum.eInsertTransaction
                 ' An already authorised original makes this voucher authorised as well and
                 ' switches the process type to update.
                 If pIsAuthorised Then
-                    mvarAuthorised = Enums.EnumClass.AuthorisationFlag.eAuthorised
+                    mvarAuthorised = Enums.EnumClass.AuthorisedEnum.Authorised
                     TrnProcessType = Enums.EnumClass.TransProcessEnum.eUpdateTransaction
                 End If
                 mvarCurrencyCode = pCurrencyCode

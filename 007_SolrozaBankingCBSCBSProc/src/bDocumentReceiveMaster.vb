@@ -503,7 +503,7 @@ Public Class bDocumentReceiveMaster
                     Return False
                 End If
 
-                If objLimitAccount.Authorised <> EnumClass.AuthorisationEnum.UnAuthorised Then
+                If objLimitAccount.Authorised <> EnumClass.AuthorisedEnum.UnAuthorised Then
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0599") & "|"
                     Return False
                 End If

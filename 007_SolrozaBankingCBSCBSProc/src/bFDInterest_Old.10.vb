@@ -433,7 +433,7 @@ FD:
                 ' The same operator is recorded as both operator and supervisor.
                 .Opr = mvarOperator
                 .Spr = mvarOperator
-                .Authorised = AuthorisationStatusEnum.Authorised
+                .Authorised = AuthorisedEnum.Authorised
                 .DepNo = iDepNo
                 GenerateFDIntthroughECS = .InsertUpdateRecord(DataUpdateEnum.Insert)
             End With

@@ -406,7 +406,7 @@ Public Class bFPData
                     For intRowNo = 0 To rsRecords.Rows.Count - 1
                         rsTemp = rsRecords.Rows(intRowNo)
                         rsTemp("Supervisor") = pSpr
-                        rsTemp("Authorised") = Enums.EnumClass.AuthorisationStatusEnum.Authorised
+                        rsTemp("Authorised") = Enums.EnumClass.AuthorisedEnum.Authorised
                         rsTemp("AuthoNode") = pAuthoNode
                         rsTemp("AuthorisedDateTime") = Now
                     Next
@@ -424,7 +424,7 @@ Public Class bFPData
                         ' it no longer counts as pending, just like a passed row.
                         rsTemp("Status") = eRecordStatus.eDelete
                         rsTemp("Supervisor") = pSpr
-                        rsTemp("Authorised") = Enums.EnumClass.AuthorisationStatusEnum.Authorised
+                        rsTemp("Authorised") = Enums.EnumClass.AuthorisedEnum.Authorised
                         rsTemp("AuthoNode") = pAuthoNode
                         rsTemp("AuthorisedDateTime") = Now
                     Next

@@ -557,7 +557,7 @@ Public Class bGuaranteeMarginChange
 
                 ' An unauthorised limit blocks the change except for the three bank natures
                 ' listed.
-                If GetBankNature() <> BankNatureEnum.ExportImportBank AndAlso GetBankNature() <> BankNatureEnum.IIBBank AndAlso GetBankNature() <> BankNatureEnum.Syndicate AndAlso objLimit.Authorised = AuthorisationEnum.Un_Authorised Then
+                If GetBankNature() <> BankNatureEnum.ExportImportBank AndAlso GetBankNature() <> BankNatureEnum.IIBBank AndAlso GetBankNature() <> BankNatureEnum.Syndicate AndAlso objLimit.Authorised = AuthorisedEnum.UnAuthorised Then
                     ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0722")
                     Return False
                 End If
@@ -632,7 +632,7 @@ Public Class bGuaranteeMarginChange
                 End If
                 ' Authorised and Supervisor are set before any voucher is built because
                 ' VoucherGeneration reads Supervisor from this object.
-                Authorised = AuthorisationEnum.Authorised
+                Authorised = AuthorisedEnum.Authorised
                 Supervisor = pSupervisor
                 objGuaraneeIssue = New dGuaranteeMarginChange
                 If objGuaraneeIssue.GetGuaranteeMarginAc(pAcno, pGuaranteeNo, mCustomerAc, mMarginAc) = True Then
@@ -797,7 +797,7 @@ Public Class bGuaranteeMarginChange
                 .TrnType = TransactionTypesEnum.Transfer
                 .Particulars = mParticulars
                 .EntryNode = mEntryNode
-                .Authorised = AuthorisationEnum.Authorised
+                .Authorised = AuthorisedEnum.Authorised
                 .OperatorID = mOperatorId
                 ' The supervisor comes from this object's property, not a parameter, so PassRecord
                 ' must set Supervisor before it calls this method.

@@ -842,7 +842,7 @@ Public Class bInsurancePremiumRequest
                             .AuthorisationNode = 1
                             .EntryNode = 1
                             .Supervisor = intTerminalId
-                            .SystemGenerated = SystemGenerated.Yes
+                            .SystemGenerated = SystemGeneratedEnum.SystemGenerated
                             .Authorised = 1
                             .TrnProcessType = TransProcessEnum.DayEnd
 
@@ -1109,7 +1109,7 @@ Public Class bInsurancePremiumRequest
                                     .AuthorisationNode = 1
                                     .EntryNode = 1
                                     .Supervisor = intTerminalId
-                                    .SystemGenerated = SystemGenerated.Yes
+                                    .SystemGenerated = SystemGeneratedEnum.SystemGenerated
                                     .Authorised = 1
                                     .TrnProcessType = TransProcessEnum.DayEnd
 

@@ -443,7 +443,7 @@ Public Class bLockerOperationCharges
             If Not GetRecord(pAutono) Then ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0243") & "|" : Exit Function
             ' An entry already marked authorised cannot be passed or rejected again. A rejected
             ' entry is also marked authorised below, so it falls under this check as well.
-            If Authorised = TransactionAuthorisedStatusEnum.TransactionAuthorised Then
+            If Authorised = AuthorisedEnum.Authorised Then
                 ErrorStr = GetBusinessMessage(BusinessResource.TransResource, "Trn0238")
                 Exit Function
             End If
@@ -470,7 +470,7 @@ Public Class bLockerOperationCharges
                 Status = 9
             End If
             Supervisor = pSupervisor
-            Authorised = TransactionAuthorisedStatusEnum.TransactionAuthorised
+            Authorised = AuthorisedEnum.Authorised
             AuthoTime = Now
             AuthoNode = pAuthoNode
             ' This save calls GenerateChargesVouchers(True) again, so the voucher checks rerun

@@ -51,7 +51,7 @@ Partial Public Class bNewDate
                 row!Operator = UserId
                 row!Supervisor = UserId
                 row!LastCorrectionOpr = 0
-                row!Authorised = EnumClass.AuthorisationEnum.NotAuthorised
+                row!Authorised = EnumClass.AuthorisedEnum.UnAuthorised
                 row!ProcessOver = EnumClass.SuccessFailureEnum.Success
                 row!CurrencyCode = CurrencyCode
                 .Rows.Add(row)
@@ -250,7 +250,7 @@ Partial Public Class bNewDate
         With objFDReprint
             .Acno = pAcno
             .DepositNo = pDepNo
-            .IsAuthorised = EnumClass.EnumAuthorise.Authorised
+            .IsAuthorised = EnumClass.AuthorisedEnum.Authorised
             .Remark = "New FD"
             .Status = EnumClass.EnumAcInfo.Open
             .Operator_Renamed = pOpr
@@ -351,7 +351,7 @@ ERR_PROC:
             .OperatorID = pOpr
             .Supervisor = pOpr
             .Status = EnumClass.EnumAcInfo.Allocated
-            .Authorised = EnumClass.EnumAuthorise.NotAuthorised
+            .Authorised = EnumClass.AuthorisedEnum.UnAuthorised
             ' Every opening stage is marked Completed so the new account needs no further
             ' data-entry screens.
             .GeneralDetProccess = EnumClass.EnumProcess.Completed

@@ -257,7 +257,7 @@ Partial Public Class bNpaCal
                         .NpaReasion5 = IIf(blnExcessDP = True, 1, 0)
                         .NpaReasion7 = IIf(blnStockRenDate = True, 1, 0)
                         .OperatorID = pOpr
-                        .Status = AuthorisationEnum.UnAuthorised
+                        .Status = AuthorisedEnum.UnAuthorised
                         .IsReversed = 0
                         .InsertUpdateRecord(DataUpdateEnum.Insert)
                     End With
@@ -273,7 +273,7 @@ Partial Public Class bNpaCal
                             .NpaReasion5 = IIf(blnExcessDP = True, 1, 0)
                             .NpaReasion7 = IIf(blnStockRenDate = True, 1, 0)
                             .OperatorID = pOpr
-                            .Status = AuthorisationEnum.Authorised
+                            .Status = AuthorisedEnum.Authorised
                             .InsertUpdateRecord(DataUpdateEnum.Update)
                         End With
                     End If
@@ -327,7 +327,7 @@ Partial Public Class bNpaCal
                             .NpaNature = NPANature.NPAInterestProvision
                             .NetAmount = .Provision
                             .OperatorID = pOpr
-                            .Status = AuthorisationEnum.UnAuthorised
+                            .Status = AuthorisedEnum.UnAuthorised
                             .IsReversed = 0
                             .ToGenerateVoucher = 1
                             ldblNPAProvInterest = .Provision
@@ -350,7 +350,7 @@ Partial Public Class bNpaCal
                             .NpaNature = NPANature.NPAPrincipalProvision
                             .NetAmount = .Provision
                             .OperatorID = pOpr
-                            .Status = AuthorisationEnum.UnAuthorised
+                            .Status = AuthorisedEnum.UnAuthorised
                             .IsReversed = 0
                             .ToGenerateVoucher = 1
                             ldblNPAProvPrin = .Provision

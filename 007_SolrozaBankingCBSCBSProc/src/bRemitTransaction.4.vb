@@ -74,28 +74,28 @@ Optional ByVal pTrnDate As Object = Nothing) As Boolean
                 With dt
                     If Not IsDBNull(dr("TrnType")) Then
                         If Not IsDBNull(dr("IsCancelAuthorised")) Then
-                            If dr("TrnType") = EnumClass.BCPOStatusEnum.BCPOCancelled And dr("IsCancelAuthorised") <> EnumClass.IsAuthorisedFlag.IsAuthorised Then
+                            If dr("TrnType") = EnumClass.BCPOStatusEnum.BCPOCancelled And dr("IsCancelAuthorised") <> EnumClass.AuthorisedEnum.Authorised Then
                                 ErrorStr &= String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0613"), dr("BatchNo"))
                                 flg = False
                             End If
                         End If
 
                         If Not IsDBNull(dr("IsRevalidationAuthorised")) Then
-                            If dr("TrnType") = EnumClass.BCPOStatusEnum.BCPOValidated And dr("IsRevalidationAuthorised") <> EnumClass.IsAuthorisedFlag.IsAuthorised Then
+                            If dr("TrnType") = EnumClass.BCPOStatusEnum.BCPOValidated And dr("IsRevalidationAuthorised") <> EnumClass.AuthorisedEnum.Authorised Then
                                 ErrorStr &= String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0614"), dr("BatchNo"))
                                 flg = False
                             End If
                         End If
 
                         If Not IsDBNull(dr("IsDuplicateAuthorised")) Then
-                            If dr("TrnType") = EnumClass.BCPOStatusEnum.BCPODuplicateIssued And dr("IsDuplicateAuthorised") <> EnumClass.IsAuthorisedFlag.IsAuthorised Then
+                            If dr("TrnType") = EnumClass.BCPOStatusEnum.BCPODuplicateIssued And dr("IsDuplicateAuthorised") <> EnumClass.AuthorisedEnum.Authorised Then
                                 ErrorStr &= String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0615"), dr("BatchNo"))
                                 flg = False
                             End If
                         End If
 
                         If Not IsDBNull(dr("IsLostAuthorised")) Then
-                            If dr("TrnType") = EnumClass.BCPOStatusEnum.L And dr("IsLostAuthorised") <> EnumClass.IsAuthorisedFlag.IsAuthorised Then
+                            If dr("TrnType") = EnumClass.BCPOStatusEnum.L And dr("IsLostAuthorised") <> EnumClass.AuthorisedEnum.Authorised Then
                                 ErrorStr &= String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0616"), dr("BatchNo"))
                                 flg = False
                             End If
@@ -232,19 +232,19 @@ Public Function fIsBCPOCancalable(Optional ByVal pBranchId As Integer = 0, _
                         ' Appending an empty string and taking Val turns a DBNull
                         ' authorisation flag into 0 instead of throwing. The DD check above
                         ' skips a null flag instead.
-                        If .Rows(0).Item("TrnType") = EnumClass.BCPOStatusEnum.BCPOCancelled And (Val(.Rows(0).Item("IsCancelAuthorised") & "") <> EnumClass.IsAuthorisedFlag.IsAuthorised) Then
+                        If .Rows(0).Item("TrnType") = EnumClass.BCPOStatusEnum.BCPOCancelled And (Val(.Rows(0).Item("IsCancelAuthorised") & "") <> EnumClass.AuthorisedEnum.Authorised) Then
                             ErrorStr &= String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0613"), .Rows(0).Item("BatchNo"))
                             flg = False
                         End If
-                        If .Rows(0).Item("TrnType") = EnumClass.BCPOStatusEnum.BCPOValidated And (Val(.Rows(0).Item("IsRevalidationAuthorised") & "") <> EnumClass.IsAuthorisedFlag.IsAuthorised) Then
+                        If .Rows(0).Item("TrnType") = EnumClass.BCPOStatusEnum.BCPOValidated And (Val(.Rows(0).Item("IsRevalidationAuthorised") & "") <> EnumClass.AuthorisedEnum.Authorised) Then
                             ErrorStr &= String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0614"), .Rows(0).Item("BatchNo"))
                             flg = False
                         End If
-                        If .Rows(0).Item("TrnType") = EnumClass.BCPOStatusEnum.BCPODuplicateIssued And (Val(.Rows(0).Item("IsDuplicateAuthorised") & "") <> EnumClass.IsAuthorisedFlag.IsAuthorised) Then
+                        If .Rows(0).Item("TrnType") = EnumClass.BCPOStatusEnum.BCPODuplicateIssued And (Val(.Rows(0).Item("IsDuplicateAuthorised") & "") <> EnumClass.AuthorisedEnum.Authorised) Then
                             ErrorStr &= String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0615"), .Rows(0).Item("BatchNo"))
                             flg = False
                         End If
-                        If .Rows(0).Item("TrnType") = EnumClass.BCPOStatusEnum.L And (Val(.Rows(0).Item("IsLostAuthorised") & "") <> EnumClass.IsAuthorisedFlag.IsAuthorised) Then
+                        If .Rows(0).Item("TrnType") = EnumClass.BCPOStatusEnum.L And (Val(.Rows(0).Item("IsLostAuthorised") & "") <> EnumClass.AuthorisedEnum.Authorised) Then
                             ErrorStr &= String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0616"), .Rows(0).Item("BatchNo"))
                             flg = False
                         End If
@@ -413,7 +413,7 @@ Optional ByVal pTrnDate As Object = Nothing) As Boolean
             With dt
                 ' Only a lost entry still awaiting authorisation blocks the reversal. Any
                 ' other transaction type passes.
-                If .Rows(0).Item("TrnType") = EnumClass.BCPOStatusEnum.L And .Rows(0).Item("IsLostAuthorised") <> EnumClass.IsAuthorisedFlag.IsAuthorised Then
+                If .Rows(0).Item("TrnType") = EnumClass.BCPOStatusEnum.L And .Rows(0).Item("IsLostAuthorised") <> EnumClass.AuthorisedEnum.Authorised Then
                     Me.ErrorStr &= String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0616"), .Rows(0).Item("BatchNo"))
                     Return False
                 Else

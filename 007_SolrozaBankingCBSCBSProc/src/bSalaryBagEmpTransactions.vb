@@ -564,7 +564,7 @@ Public Class bSalaryBagEmpTransactions : Inherits BusinessCommon
             mPayOrder.OperatorID = Me.PaidBy
             mPayOrder.EntryNode = Me.EntryNode
             mPayOrder.EntryTime = Now
-            mPayOrder.Authorised = AuthorisedEnum.yes
+            mPayOrder.Authorised = AuthorisedEnum.Authorised
             mPayOrder.Supervisor = Me.PaidBy
             mPayOrder.AuthorisationNode = Me.EntryNode
             mPayOrder.AuthorisationTime = Now
@@ -639,7 +639,7 @@ Public Class bSalaryBagEmpTransactions : Inherits BusinessCommon
             mDebitVoucher.OperatorID = Me.PaidBy
             mDebitVoucher.EntryNode = Me.EntryNode
             mDebitVoucher.EntryTime = Now
-            mDebitVoucher.Authorised = AuthorisedEnum.yes
+            mDebitVoucher.Authorised = AuthorisedEnum.Authorised
             mDebitVoucher.Supervisor = Me.PaidBy
             mDebitVoucher.AuthorisationNode = Me.EntryNode
             mDebitVoucher.AuthorisationTime = Now

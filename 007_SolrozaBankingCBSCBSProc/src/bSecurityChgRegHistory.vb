@@ -325,7 +325,7 @@ Public Class bSecurityChgRegHistory
                     blnPass = True
 
                     AuthoDate = sysDate
-                    Authorised = Enums.EnumClass.AuthorisationEnum.Authorised
+                    Authorised = Enums.EnumClass.AuthorisedEnum.Authorised
                     Supervisor = iSpr
                     InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update)
 
@@ -352,7 +352,7 @@ Public Class bSecurityChgRegHistory
                     AuthoDate = sysDate
                     ' A rejection is still stored as Authorised. Only Status tells it apart
                     ' from a pass.
-                    Authorised = Enums.EnumClass.AuthorisationEnum.Authorised
+                    Authorised = Enums.EnumClass.AuthorisedEnum.Authorised
                     Status = Enums.EnumClass.LoanAccountStatusEnum.Rejected
                     Supervisor = iSpr
                     ' Set before the save below for the same reason as blnPass.

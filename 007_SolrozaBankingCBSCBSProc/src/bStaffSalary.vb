@@ -678,7 +678,7 @@ Public Class bStaffSalary
                 End If
 
                 If Not (dt.Rows(0).IsNull("Authorised")) Then
-                    If dt.Rows(0)("Authorised") <> AuthorisationEnum.Unauthorised Then
+                    If dt.Rows(0)("Authorised") <> AuthorisedEnum.UnAuthorised Then
                         ErrorStr = ErrorStr + GetBusinessMessage(BusinessResource.TransResource, "Trn0028") & "|"
                         Return False
                     End If

@@ -251,7 +251,7 @@ Partial Public Class bStandingInstruction
                 If Not Me.blnPass And Not Me.blnReject Then
                     ' This runs before FillRs, while the row still holds the stored values.
                     Me.RecordChanges()
-                    Me.Authorised = AuthorisedEnum.Edit
+                    Me.Authorised = AuthorisedEnum.UNAUTHORISED_MODIFIED
                 End If
             End If
 
@@ -316,7 +316,7 @@ Partial Public Class bStandingInstruction
             ElseIf UpdateMode = DataUpdateEnum.Update Then
                 dr = rsMain.Rows(0)
                 If Not Me.blnPass And Not Me.blnReject Then
-                    ' A plain edit here sets Authorised to 3, not to AuthorisedEnum.Edit.
+                    ' A plain edit here sets Authorised to 3, not to AuthorisedEnum.UNAUTHORISED_MODIFIED.
                     Me.Authorised = 3
                 End If
             End If

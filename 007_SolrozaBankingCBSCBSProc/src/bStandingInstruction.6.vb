@@ -370,7 +370,7 @@ Partial Public Class bStandingInstruction
                             objDailyTransactions.OperatorID = UserId
                             objDailyTransactions.Supervisor = UserId
                             objDailyTransactions.TrnType = EnumTransactionType.Withdrawal
-                            objDailyTransactions.SystemGenerated = SystemGeneratedEnum.System
+                            objDailyTransactions.SystemGenerated = SystemGeneratedEnum.SystemGenerated
 
                             objDailyTransactions.VoucherTakenFrom = EnumClass.ModuleTypesEnum.SI
 
@@ -752,7 +752,7 @@ Partial Public Class bStandingInstruction
                                         objDailyTransactions.EntryNode = NodeID
                                         objDailyTransactions.OperatorID = UserId
                                         objDailyTransactions.Supervisor = UserId
-                                        objDailyTransactions.SystemGenerated = SystemGeneratedEnum.System
+                                        objDailyTransactions.SystemGenerated = SystemGeneratedEnum.SystemGenerated
                                         objDailyTransactions.TrnProcessType = EnumClass.TransProcessEnum.SI
 
                                         ' strSchNature was captured when the debit account was
@@ -787,7 +787,7 @@ Partial Public Class bStandingInstruction
                                         objDailyTransactions.EntryNode = NodeID
                                         objDailyTransactions.OperatorID = UserId
                                         objDailyTransactions.Supervisor = UserId
-                                        objDailyTransactions.SystemGenerated = SystemGeneratedEnum.System
+                                        objDailyTransactions.SystemGenerated = SystemGeneratedEnum.SystemGenerated
                                         objDailyTransactions.TrnProcessType = EnumClass.TransProcessEnum.SI
                                         objDailyTransactions.VoucherType = EnumClass.VoucherTypesEnum.PAYMENT
                                         objDailyTransactions.ServiceTaxVoucherInfo = oRow("STSIChargesVoucherInfo") & ""

@@ -214,7 +214,7 @@ Public Class bSupple
                 .OperatorID = UserId
                 ' Entries go in already authorised, with the entry node and user also recorded as
                 ' authoriser and supervisor.
-                .Authorised = TrnAuthorisedEnum.Authorised
+                .Authorised = AuthorisedEnum.Authorised
                 .AuthorisationNode = NodeID
                 .AuthorisationTime = Now()
                 .Supervisor = UserId

@@ -527,7 +527,7 @@ Public Class bTrnClearingAscii
                             ' For example, batch 17 gives "Booking Through Ascii File, Batch
                             ' Id:17".
                             .Particulars = "Booking Through Ascii File, Batch Id:" & lgBatchId
-                            .Authorised = TransactionAuthorisedEnum.AUTHORISED
+                            .Authorised = AuthorisedEnum.Authorised
                             If .IsValid = True Then
                                 ' The result of each booking is overwritten by the next row and
                                 ' then by the batch save at the end. A failed booking does not

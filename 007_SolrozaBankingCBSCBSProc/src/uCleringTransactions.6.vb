@@ -103,7 +103,7 @@ Partial Public Class uCleringTransactions
                             objTo.VoucherType = VoucherTypesEnum.CO
                         End If
                         objTo.VoucherTakenFrom = VoucherTakenFrom
-                        objTo.SystemGenerated = SystemGeneratedTypesEnum.NotGenerated
+                        objTo.SystemGenerated = SystemGeneratedEnum.NotGenerated
                         objTo.ScrollID = ScrollID
                         objTo.EntryNode = EntryNode
                         objTo.Status = StatusTypesEnum.Good

@@ -301,7 +301,7 @@ Partial Public Class uDailyTransactions
 
                     If UpdateMode = DataUpdateEnum.Update Then
                         If TrnProcessType = TransProcessEnum.Supervisor Then
-                            .Authorised = AuthorisationEnum.Authorised
+                            .Authorised = AuthorisedEnum.Authorised
                             .RespondSupervisor = mSupervisor
                         End If
 
@@ -338,7 +338,7 @@ Partial Public Class uDailyTransactions
                     End If
 
                     If (UpdateMode = DataUpdateEnum.Insert) Then
-                        .Authorised = AuthorisationEnum.UnAuthorised
+                        .Authorised = AuthorisedEnum.UnAuthorised
                         ' Ind and Status follow the nature code: 2 when CrDr is below 4,
                         ' otherwise 1.
                         If (CrDr < 4) Then
@@ -368,7 +368,7 @@ Partial Public Class uDailyTransactions
                         ' would, and then overrides Status with FrontDesk.
                         If TrnProcessType = TransProcessEnum.Supervisor Or TrnProcessType = TransProcessEnum.FrontDesk Then
                             .IssueSupervisor = mSupervisor
-                            .Authorised = AuthorisationEnum.Authorised
+                            .Authorised = AuthorisedEnum.Authorised
                             If TrnProcessType = TransProcessEnum.FrontDesk Then .Status = PendingTransactionEnum.FrontDesk
                         End If
 

@@ -519,7 +519,7 @@ Partial Public Class uDailyTransactions
 
                 'Call updatechequedetails in insert mode only for those occurences like loan disbursement or GL operation when their auth details are entered while entering transaction(unathorisation). In case of this unauth amt is flaged of amt flags.
                 If TrnProcessType = TransProcessEnum.TransInComplete And Not PostOffLine _
-                    AndAlso (Authorised = TransAuthStatusEnum.Authorised And Status = TransStatusEnum.UnAuthorisedStatus) Then
+                    AndAlso (Authorised = AuthorisedEnum.Authorised And Status = TransStatusEnum.UnAuthorisedStatus) Then
                     UpdateChequeDetails(UpdateMode)
                 End If
 

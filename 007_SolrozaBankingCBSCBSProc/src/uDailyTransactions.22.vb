@@ -58,7 +58,7 @@ Partial Public Class uDailyTransactions
                     Me.Particulars = "Funds Transfered To A/c:" & dblCrAcno & " , Amount:" & decChargeAmount
 
                     Me.TrnProcessType = TransProcessEnum.Clearing
-                    Me.SystemGenerated = SystemGeneretedEnum.System_Generated
+                    Me.SystemGenerated = SystemGeneratedEnum.SystemGenerated
                     Me.VoucherType = VoucherTypesEnum.StandardVoucher
                     Me.VoucherTakenFrom = ModuleTypesEnum.FixedDeposit
                     Me.Operator_Renamed = lgOpr

@@ -243,7 +243,7 @@ Partial Public Class uDailyTransactions
                                 If objTrans Is Nothing Then
                                     objTrans = New dDailytransactions
                                 End If
-                                objTrans.InsertSBCATODEntry(pAutoNo, pBranchCode, pTrnDate, pAcno, .LimitNumber, .CustCreditLineNo, pOpr, pEntryNode, AuthorisationEnum.UnAuthorised, 1)
+                                objTrans.InsertSBCATODEntry(pAutoNo, pBranchCode, pTrnDate, pAcno, .LimitNumber, .CustCreditLineNo, pOpr, pEntryNode, AuthorisedEnum.UnAuthorised, 1)
                             End If
                         End With
                     End If

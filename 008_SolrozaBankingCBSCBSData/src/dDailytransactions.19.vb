@@ -467,7 +467,7 @@ IntOfflineSkip:
                 .dlyBranchCode = OprBranch
                 .dlyAcno = dblAcBrHOAcno
             End If
-            .dlySystemGenerated = SystemGenerated.SystemGenerated
+            .dlySystemGenerated = SystemGeneratedEnum.SystemGenerated
             .dlyValueDate = .TrnDate
             ' Audit-nature banks post module 1008 with trn type 6 on every system leg instead of
             ' 11 (or 3 for the party leg).
@@ -492,7 +492,7 @@ IntOfflineSkip:
             .dlyChequeNo = 0
             .dlyDepositNumber = 0
             .dlyStatus = 0
-            .dlyAuthorised = TrnAuthorisedEnum.Authorised
+            .dlyAuthorised = AuthorisedEnum.Authorised
             .dlyFundsTrf = FundsTransferType.FunsTrf
             .dlyTrnProcessType = TransProcessEnum.Teller
 
@@ -542,7 +542,7 @@ IntOfflineSkip:
             .dlyAuto = 0
             .dlyAcno = .Acno
             .dlyBranchCode = OprBranch
-            .dlySystemGenerated = SystemGenerated.None
+            .dlySystemGenerated = SystemGeneratedEnum.NotGenerated
             .dlyChequeDate = datChequeDate
             .dlyChequeNo = lngChequeNo
             .dlyDepositNumber = intDepositNumber
@@ -642,7 +642,7 @@ IntOfflineSkip:
                 .dlyAuto = 0
                 .dlyBranchCode = dblHOBranchCode
                 .dlyAcno = dblHoAcno
-                .dlySystemGenerated = SystemGenerated.SystemGenerated
+                .dlySystemGenerated = SystemGeneratedEnum.SystemGenerated
                 .dlyValueDate = .TrnDate
                 If TrnNature = BankAudit.Audit AndAlso VoucherTakenFrom = 1008 Then
                     .dlyTrnType = 6
@@ -661,7 +661,7 @@ IntOfflineSkip:
                 .dlyChequeNo = 0
                 .dlyDepositNumber = 0
                 .dlyStatus = 0
-                .dlyAuthorised = TrnAuthorisedEnum.Authorised
+                .dlyAuthorised = AuthorisedEnum.Authorised
                 .dlyFundsTrf = FundsTransferType.FunsTrf
                 .dlyTrnProcessType = TransProcessEnum.Teller
                 .dlySystemGenerated = 1
@@ -686,7 +686,7 @@ IntOfflineSkip:
                     .dlyAuto = 0
                     .dlyBranchCode = dblHoBranchCode
                     .dlyAcno = dblHOOprAcno
-                    .dlySystemGenerated = SystemGenerated.SystemGenerated
+                    .dlySystemGenerated = SystemGeneratedEnum.SystemGenerated
                     .dlyValueDate = .TrnDate
                     If TrnNature = BankAudit.Audit AndAlso VoucherTakenFrom = 1008 Then
                         .dlyTrnType = 6
@@ -701,7 +701,7 @@ IntOfflineSkip:
                     .dlyChequeNo = 0
                     .dlyDepositNumber = 0
                     .dlyStatus = 0
-                    .dlyAuthorised = TrnAuthorisedEnum.Authorised
+                    .dlyAuthorised = AuthorisedEnum.Authorised
                     .dlyFundsTrf = FundsTransferType.FunsTrf
                     .dlyTrnProcessType = TransProcessEnum.Teller
                     .dlySystemGenerated = 1

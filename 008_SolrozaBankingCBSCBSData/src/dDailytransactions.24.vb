@@ -270,7 +270,7 @@ Partial Public Class dDailytransactions
                             dr.Item("Status") = 0
                             dr.Item("Type") = DBNull.Value
                             dr.Item("FriTransIndicator") = FriTransIndicatorEnum.FriTransIndicator_SuppVchr
-                            dr.Item("SystemGenerated") = SystemGenerationEnum.SysGen_Actual
+                            dr.Item("SystemGenerated") = SystemGeneratedEnum.SystemGenerated
                             dr.Item("CrDr") = pCrDr
                             ' Amount and CurrencyAmount are equal because CurrencyRate is set
                             ' to 1 below.

@@ -218,7 +218,7 @@ NoInter:
                     .dlyChequeNo = 0
                     .dlyDepositNumber = 0
                     .dlyStatus = 0
-                    .dlyAuthorised = Enums.EnumClass.AuthorisedTransEnum.YesTransaction
+                    .dlyAuthorised = Enums.EnumClass.AuthorisedEnum.Authorised
                     .dlyFundsTrf = Enums.EnumClass.FundsTrfTransEnum.IsFundTrfTransaction
                     .dlyTrnProcessType = Enums.EnumClass.TransProcessEnum.AutoTransaction
                     If Proc_InsertDailyTrans_SP(pobjDB, cnSP, tnSP) = False Then

@@ -60,10 +60,10 @@ Public Class dSecurityAuctionMst
             ' adjusted. SecurityValue is NULL when the account has no unadjusted limit rows.
             SqlStr = "select a.Acno,a.Name as AcName,am.ClearBalance,l.Principle,l.LoanMaturityDate,(Select SUM(lm.StockValue) from LimitAccount lm where lm.acno=a.acno and (lm.status is null or lm.status<>" & EnumClass.Status.Adjusted & ") ) as SecurityValue from accounts a ,accountmaster am,LoanDetails L" & _
                         " where a.acno =am.acno and a.acno =l.AcNo and a.AcType=" & pAcType & " and a.branchcode=" & pBranchCode & _
-                        " and (a.status is null or a.status<>" & EnumClass.Status.Adjusted & ") and (a.authorised=" & EnumClass.Authorised.No & " or a.authorised is null)" & _
+                        " and (a.status is null or a.status<>" & EnumClass.Status.Adjusted & ") and (a.authorised=" & EnumClass.AuthorisedEnum.UnAuthorised & " or a.authorised is null)" & _
                         " and am.clearbalance<0" & _
                         " and l.LoanMaturityDate<'" & GetDateStringForSQL(pWorkingDate) & "' " & _
-                        " and a.acno not in (Select acno from SecurityAuctionMst where (authorised=" & EnumClass.Authorised.No & " or (authorised=" & EnumClass.Authorised.Yes & " and status<>" & EnumClass.Status.DeleteUpdate & " and status<>" & EnumClass.Status.Adjusted & ")) ) order by a.acno"
+                        " and a.acno not in (Select acno from SecurityAuctionMst where (authorised=" & EnumClass.AuthorisedEnum.UnAuthorised & " or (authorised=" & EnumClass.AuthorisedEnum.Authorised & " and status<>" & EnumClass.Status.DeleteUpdate & " and status<>" & EnumClass.Status.Adjusted & ")) ) order by a.acno"
             Return (OpenDataTable(SqlStr, TableName))
         Catch excp As Exception
             'Error Handler
@@ -76,13 +76,13 @@ Public Class dSecurityAuctionMst
             Dim SqlStr As String
             ' Apart from the duplicate check, the caller's account list is the only filter here.
             ' Balance, maturity, type and branch are not checked again. The literal 0,0 for status
-            ' and authorised must stay equal to Unadjusted and Authorised.No, or
+            ' and authorised must stay equal to Unadjusted and AuthorisedEnum.UnAuthorised, or
             ' GetListForAuctionEntryAutho will not find the new rows. EntryDate is the working
             ' date, while EntryTime is the database clock.
             SqlStr = "Insert into SecurityAuctionMst (BranchCode,AuctionDate,AcNo,OutstandingBalance,SecurityValue,LoanAmount,EntryDate,EntryOpr,EntryNode,EntryTime,status,authorised)  select a.branchcode,'" & GetDateStringForSQL(pAuctionDate) & "' as AuctionDate,a.Acno,am.ClearBalance as OutstandingBalance,(Select SUM(lm.StockValue) from LimitAccount lm where lm.acno=a.acno and (lm.status is null or lm.status<>" & EnumClass.Status.Adjusted & ") ) as SecurityValue,l.Principle as LoanAmount,'" & GetDateStringForSQL(pWorkingDate) & "'," & pEntryOpr & "," & pEntryNode & "," & IIf(DBType = EnumClass.DataBaseTypeEnum.Oracle, "sysdate", "getdate()") & ",0,0" & _
                         " from accounts a ,accountmaster am,LoanDetails L" & _
                         " where a.acno =am.acno and a.acno =l.AcNo " & _
-                        " and a.acno not in (Select acno from SecurityAuctionMst where (authorised=" & EnumClass.Authorised.No & " or (authorised=" & EnumClass.Authorised.Yes & " and status<>" & EnumClass.Status.DeleteUpdate & " and status<>" & EnumClass.Status.Adjusted & ")) )" & _
+                        " and a.acno not in (Select acno from SecurityAuctionMst where (authorised=" & EnumClass.AuthorisedEnum.UnAuthorised & " or (authorised=" & EnumClass.AuthorisedEnum.Authorised & " and status<>" & EnumClass.Status.DeleteUpdate & " and status<>" & EnumClass.Status.Adjusted & ")) )" & _
                         " and a.acno in (" & CheckAcNoList(pAcNoList) & ")"
             ' If no account qualifies, nothing is inserted and True is still returned. Failures
             ' come back only as exceptions.
@@ -102,7 +102,7 @@ Public Class dSecurityAuctionMst
             SqlStr = "select sa.autono,a.Acno,a.Name as AcName,sa.OutstandingBalance as ClearBalance,sa.LoanAmount as Principle,sa.SecurityValue,sa.EntryDate,sa.AuctionDate,sa.EntryNode,u1.alphacode as EntryOprAlpha " & _
                     " from accounts a,SecurityAuctionMst sa" & _
                     " Left outer join Users u1 on sa.EntryOpr=u1.code " & _
-                    " where (a.status is null or a.status<>" & EnumClass.Status.Adjusted & ") and a.acno =sa.acno and a.branchcode=" & pBranchCode & " and sa.Status=" & EnumClass.Status.Unadjusted & " and sa.Authorised=" & EnumClass.Authorised.No & " " & _
+                    " where (a.status is null or a.status<>" & EnumClass.Status.Adjusted & ") and a.acno =sa.acno and a.branchcode=" & pBranchCode & " and sa.Status=" & EnumClass.Status.Unadjusted & " and sa.Authorised=" & EnumClass.AuthorisedEnum.UnAuthorised & " " & _
                     " order by a.acno"
             Return (OpenDataTable(SqlStr, TableName))
         Catch excp As Exception
@@ -119,7 +119,7 @@ Public Class dSecurityAuctionMst
     Public Function PassRejectAuctionEntry(ByVal pAuthoType As EnumClass.TransactionPassRejectEnum, ByVal pWorkingDate As Date, ByVal pAuthoOpr As Integer, ByVal pAuthoNode As Integer, ByVal pAcNoList As String) As Boolean
         Dim strSQL As StringBuilder = New StringBuilder()
         Try
-            strSQL.Append("Update SecurityAuctionMst Set Authorised=" & EnumClass.Authorised.Yes & ",")
+            strSQL.Append("Update SecurityAuctionMst Set Authorised=" & EnumClass.AuthorisedEnum.Authorised & ",")
             If pAuthoType = EnumClass.TransactionPassRejectEnum.Reject Then
                 strSQL.Append("status=" & EnumClass.Status.Adjusted & ",")
             End If
@@ -129,7 +129,7 @@ Public Class dSecurityAuctionMst
                                 ",AuthoTime=" & IIf(DBType = EnumClass.DataBaseTypeEnum.Oracle, "sysdate", "getdate()") & "")
             ' Only pending entries are touched, so a repeated call does not overwrite existing
             ' authorisation stamps.
-            strSQL.Append(" Where Status=" & EnumClass.Status.Unadjusted & " and authorised=" & EnumClass.Authorised.No & " ")
+            strSQL.Append(" Where Status=" & EnumClass.Status.Unadjusted & " and authorised=" & EnumClass.AuthorisedEnum.UnAuthorised & " ")
             If pAuthoType <> EnumClass.TransactionPassRejectEnum.Reject Then
                 ' A pass skips rows entered by the same operator, and those rows are left
                 ' untouched while True is still returned. A reject has no such check, so an
@@ -157,7 +157,7 @@ Public Class dSecurityAuctionMst
                     " from accounts a,SecurityAuctionMst sa" & _
                     " Left outer join Users u1 on sa.EntryOpr=u1.code" & _
                     " Left outer join Users u2 on sa.AuthoOpr=u2.code " & _
-                    " where (a.status is null or a.status<>" & EnumClass.Status.Adjusted & ") and a.acno =sa.acno and a.AcType=" & pAcType & " and a.branchcode=" & pBranchCode & " and sa.status=" & EnumClass.Status.Unadjusted & " and sa.authorised=" & EnumClass.Authorised.Yes & " and (sa.DailyAuto is null or sa.DailyAuto=0)" & _
+                    " where (a.status is null or a.status<>" & EnumClass.Status.Adjusted & ") and a.acno =sa.acno and a.AcType=" & pAcType & " and a.branchcode=" & pBranchCode & " and sa.status=" & EnumClass.Status.Unadjusted & " and sa.authorised=" & EnumClass.AuthorisedEnum.Authorised & " and (sa.DailyAuto is null or sa.DailyAuto=0)" & _
                     " order by a.acno"
             Return (OpenDataTable(SqlStr, TableName))
         Catch excp As Exception
@@ -172,7 +172,7 @@ Public Class dSecurityAuctionMst
             ' Setting Authorised back to No with DeleteUpdate moves the entry into the cancel
             ' authorisation list. While the cancel is pending, the row still counts in the
             ' duplicate check, so the account cannot be entered for auction again.
-            SqlStr = "Update SecurityAuctionMst Set Authorised=" & EnumClass.Authorised.No & ",Status=" & EnumClass.Status.DeleteUpdate & ", CancelDate='" & GetDateStringForSQL(pWorkingDate) & "'," & " CancelOpr=" & pCancelOpr & ",CancelNode=" & pCancelNode & ",CancelTime=" & IIf(DBType = EnumClass.DataBaseTypeEnum.Oracle, "sysdate", "getdate()") & "" & " Where Status=" & EnumClass.Status.Unadjusted & " and authorised=" & EnumClass.Authorised.Yes & " and acno in (" & CheckAcNoList(pAcNoList) & ") and (DailyAuto is null or DailyAuto=0)"
+            SqlStr = "Update SecurityAuctionMst Set Authorised=" & EnumClass.AuthorisedEnum.UnAuthorised & ",Status=" & EnumClass.Status.DeleteUpdate & ", CancelDate='" & GetDateStringForSQL(pWorkingDate) & "'," & " CancelOpr=" & pCancelOpr & ",CancelNode=" & pCancelNode & ",CancelTime=" & IIf(DBType = EnumClass.DataBaseTypeEnum.Oracle, "sysdate", "getdate()") & "" & " Where Status=" & EnumClass.Status.Unadjusted & " and authorised=" & EnumClass.AuthorisedEnum.Authorised & " and acno in (" & CheckAcNoList(pAcNoList) & ") and (DailyAuto is null or DailyAuto=0)"
             ExecuteQuery(SqlStr)
             Return True
         Catch excp As Exception
@@ -188,7 +188,7 @@ Public Class dSecurityAuctionMst
             SqlStr = "select sa.autono,a.Acno,a.Name as AcName,sa.OutstandingBalance as ClearBalance,sa.LoanAmount as Principle,sa.SecurityValue,sa.EntryDate,sa.AuctionDate,sa.CancelDate, sa.CancelRemarks,sa.CancelNode,u3.alphacode as CancelOprAlpha " & _
                      " from accounts a,SecurityAuctionMst sa" & _
                      " Left outer join Users u3 on sa.CancelOpr=u3.code" & _
-                     " where (a.status is null or a.status<>" & EnumClass.Status.Adjusted & ") and a.acno =sa.acno and a.branchcode=" & pBranchCode & " and sa.status=" & EnumClass.Status.DeleteUpdate & " and sa.authorised=" & EnumClass.Authorised.No & " and (sa.DailyAuto is null or sa.DailyAuto=0)" & _
+                     " where (a.status is null or a.status<>" & EnumClass.Status.Adjusted & ") and a.acno =sa.acno and a.branchcode=" & pBranchCode & " and sa.status=" & EnumClass.Status.DeleteUpdate & " and sa.authorised=" & EnumClass.AuthorisedEnum.UnAuthorised & " and (sa.DailyAuto is null or sa.DailyAuto=0)" & _
                       " order by a.acno"
             Return (OpenDataTable(SqlStr, TableName))
         Catch excp As Exception
@@ -205,7 +205,7 @@ Public Class dSecurityAuctionMst
     Public Function PassRejectAuctionCancel(ByVal pAuthoType As EnumClass.TransactionPassRejectEnum, ByVal pWorkingDate As Date, ByVal pCanelAuthoOpr As Integer, ByVal pCancelAuthoNode As Integer, ByVal pAcNoList As String) As Boolean
         Dim strSQL As StringBuilder = New StringBuilder()
         Try
-            strSQL.Append("Update SecurityAuctionMst Set Authorised=" & EnumClass.Authorised.Yes & ",")
+            strSQL.Append("Update SecurityAuctionMst Set Authorised=" & EnumClass.AuthorisedEnum.Authorised & ",")
             If pAuthoType = EnumClass.TransactionPassRejectEnum.Reject Then
                 strSQL.Append("status=" & EnumClass.Status.Unadjusted & ",")
             End If
@@ -213,7 +213,7 @@ Public Class dSecurityAuctionMst
                                 " CancelAuthOpr=" & pCanelAuthoOpr & _
                                 ",CancelAuthNode=" & pCancelAuthoNode & _
                                 ",CancelAuthTime=" & IIf(DBType = EnumClass.DataBaseTypeEnum.Oracle, "sysdate", "getdate()") & "")
-            strSQL.Append(" Where Status=" & EnumClass.Status.DeleteUpdate & " and authorised=" & EnumClass.Authorised.No & " and (DailyAuto is null or DailyAuto=0)")
+            strSQL.Append(" Where Status=" & EnumClass.Status.DeleteUpdate & " and authorised=" & EnumClass.AuthorisedEnum.UnAuthorised & " and (DailyAuto is null or DailyAuto=0)")
             If pAuthoType <> EnumClass.TransactionPassRejectEnum.Reject Then
                 ' A pass skips rows cancelled by the same operator, and those rows are left
                 ' untouched without error. A reject has no such check.
@@ -243,7 +243,7 @@ Public Class dSecurityAuctionMst
                     " Left outer join Users u1 on sa.EntryOpr=u1.code" & _
                     " Left outer join Users u2 on sa.AuthoOpr=u2.code " & _
                     " Left outer join AccountType at on at.Code=a.actype and at.currencycode=a.currencycode " & _
-                    " where (a.status is null or a.status<>" & EnumClass.Status.Adjusted & ") and a.AcType=" & pAcType & " and a.branchcode=" & pBranchCode & " and sa.status=" & EnumClass.Status.Unadjusted & " and sa.authorised=" & EnumClass.Authorised.Yes & " and (sa.DailyAuto is null or sa.DailyAuto=0)" & _
+                    " where (a.status is null or a.status<>" & EnumClass.Status.Adjusted & ") and a.AcType=" & pAcType & " and a.branchcode=" & pBranchCode & " and sa.status=" & EnumClass.Status.Unadjusted & " and sa.authorised=" & EnumClass.AuthorisedEnum.Authorised & " and (sa.DailyAuto is null or sa.DailyAuto=0)" & _
                     " order by a.acno"
             Return (OpenDataTable(SqlStr, TableName))
         Catch excp As Exception
