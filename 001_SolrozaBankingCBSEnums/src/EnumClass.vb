@@ -3698,15 +3698,10 @@ Public Class EnumClass
 
     Public Enum ModuleTypesEnum
         POFC
-        Advance
-        Voucher
         BaseGLTrn
         BaseLoanPay
         TransferVoucherForLoanDueSilentInt
-        DailyTrn
         Vouchers
-        Remittance
-        Deposit
         Head_Office
         CIF
         bDDIssueO
@@ -3718,17 +3713,13 @@ Public Class EnumClass
         GLTransactions
         OthersModule
         HeadCasher
-        Cashier
         TRANSACTIONMODULE
         CASHIERMODULE
-        Payorder
         DemandDraft
-        Loans
         mtCharges
         NotSet
         CHequeTransaction
         PostageCharges
-        Clearing
         InwardClearingModule
         SBModule
         ConvClearingModule
@@ -3737,17 +3728,12 @@ Public Class EnumClass
         OCCOBCReceive
         ClearingReturn
         ClearingModule
-        Cash
         Investment
         CommemoriveSales
-        mtCommemorative
-        Commemo
         MT_COMMEMO_STOCK_RETURN
         enmDaily
         enmDDFI
         OtherThanTransactions
-        Teller
-        Transaction
         PayOrderSale
         RemittanceModule
         AccountsEntry
@@ -3763,7 +3749,6 @@ Public Class EnumClass
         HeadOfficeTransactionEntry
         Utility
         ChequePayment
-        FundTransfer
         LoanAmountDisbursement
         LoanInstallmentCollection
         ForeignInwardRemittance
@@ -3794,14 +3779,10 @@ Public Class EnumClass
         REV_REV_AGST_TEMP
         ADMIN_EXP
         TERM_LOANS
-        Transactions
         Dr_Charges
-        Other_Payment
         TDS
         BankAccount
-        eOtherPayments
         eWITHHOLDING_TAX
-        Loan
         frmSNT
         frmMC
         frmPSB
@@ -3823,7 +3804,6 @@ Public Class EnumClass
         ECSTransationModule
         Branch
         TermDepositModule
-        mtRemittance
         RDIntOrAgentComm
         SixPracticeModule
         BatchPosting
@@ -3854,28 +3834,20 @@ Public Class EnumClass
         FILE_LOAD_TRN
         ABBA_Trn
         PIGMY_Trn
-        Funds_Transfer
         Bulk_Transfer
         Guarantee_Trn
         sms_alerts
         InwardReturn
         DepositModule
         LoanModule
-        motDailyTrans
         Daily
-        gDailyModule
         FDInterest
         InterestProcessing
         ScrollModules
-        Account
         Chq_Ser
         ClampBased
         ModBegin
-        FD
-        TermDeposit
         frmMDIMain
-        TermDeposits
-        DayEnd
         DepositRecon
         Savings
         IntPayableForSaving
@@ -3884,13 +3856,8 @@ Public Class EnumClass
         Upload
         FriTransactions
         Guarantee_Advances
-        ModGuarantee
-        BankGuarantee
         Insurance
-        Guarantee
         BankGuaranteeModule
-        VTIBC
-        VTAccounts
         CODayEnd
         Interest
         INB
@@ -3899,7 +3866,6 @@ Public Class EnumClass
         enmMTLoanPreCloser
         ControlRoom
         LoanSubsidy
-        eLocker
         ClearingAdjustments
         Locker
         modLotMaster
@@ -3907,10 +3873,8 @@ Public Class EnumClass
         NPA
         PopGenerated
         enuHoForm
-        enAccounts
         OBC
         OCC
-        TakenFromOutwardClearing
         PDCTransactions
         RTGSOut_42
         NEFTOut_93
@@ -3920,7 +3884,6 @@ Public Class EnumClass
         DDIssue
         dtCashInstruments
         SALARY
-        mstSI
         eSICreationCharges
         SI
         StopPaymentChargesNReversalCharges
@@ -3944,7 +3907,6 @@ Public Class EnumClass
         OutwardClearingFile
         Receivable
         DealWithBankAE
-        vbPigmy
         scrollVoucherModule
         SBA_DDI
         ParallelEntry
@@ -3952,12 +3914,9 @@ Public Class EnumClass
         enuCreditAdvices
         enuICC
         enuIBC
-        enuClearing
         enuBills
         LoansAndAdvances
         NA
-        DailyTransaction
-        mdlTransaction
         ChequeTransferwithoutCBS
         HOST_CASH_Coupons_ICONS
         ByCBS
@@ -3969,8 +3928,6 @@ Public Class EnumClass
         CodeDetails
         LoanAccountTiny
         RetailProducts
-        ModuleOtherPayment
-        ModuleTermDeposits
         CBS_Transactions
         ExchangeCounterModule
         NEFT_Files
@@ -3989,8 +3946,6 @@ Public Class EnumClass
         ModuleRegistrar
         AccountClose
         gFoodCouponVoucher
-        gCashWithDrawal
-        gLoanDisburse
         gPayOrderCancel
         gDepositLoanLinking
         gPrematureFDClosure
@@ -4008,7 +3963,6 @@ Public Class EnumClass
         ATM_Withdrawal
         ATMEJBAnk
         BRANCH_BALANCING
-        mGLTrans
         mChequeInstruments
         FundsTransfer
         IssueOfTickets

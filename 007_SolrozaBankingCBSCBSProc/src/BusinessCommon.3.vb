@@ -132,7 +132,7 @@ Partial Public Class BusinessCommon
                 ' can be traced back to it.
                 .Particulars = pObjDailyTrn.Particulars & ",against Trans# " & dblTrnAuto
                 .VoucherType = EnumClass.VoucherTypesEnum.Voucher
-                .VoucherTakenFrom = EnumClass.ModuleTypesEnum.Voucher
+                .VoucherTakenFrom = EnumClass.ModuleTypesEnum.Vouchers
                 .TDBatchNumber = pObjDailyTrn.TDBatchNumber
                 .ScrollID = pObjDailyTrn.ScrollID
                 .Authorised = 1

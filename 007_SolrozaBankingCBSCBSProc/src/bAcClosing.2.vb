@@ -86,7 +86,7 @@ Partial Public Class bAcClosing
                                                 .AuthorisationNode = 1
                                                 .DenominationFlag = 1
                                                 .TrnProcessType = EnumClass.TransProcessEnum.EntryfromFront
-                                                .VoucherTakenFrom = EnumClass.ModuleTypesEnum.DailyTrn
+                                                .VoucherTakenFrom = EnumClass.ModuleTypesEnum.DailyTransactions
                                                 .VoucherType = EnumClass.VoucherTypesEnum.PaymentVoucher
 
                                                 If Not dailytransaction.IsValidForBalanceShort Then

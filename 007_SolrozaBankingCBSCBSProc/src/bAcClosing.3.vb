@@ -280,7 +280,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                                 .CrDr = TransactionNatureEnum.Dr
                                 .TrnType = 3
                                 .Particulars = " Transfer for Commission on PO/DD while Ac closing : AcNo = " & .RemitDetails.Acno
-                                .VoucherTakenFrom = ModuleTypesEnum.Remittance
+                                .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                                 .VoucherType = VoucherTypesEnum.BDAC
                                 .OperatorID = dtAcclosing.Rows(0)("ClosingOperator")
                                 .EntryTime = TimeOfDay
@@ -316,7 +316,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                                 .CrDr = TransactionNatureEnum.Dr
                                 .TrnType = 3
                                 .Particulars = " Transfer for PO/DD on Ac close : AcNo = " & .RemitDetails.Acno
-                                .VoucherTakenFrom = ModuleTypesEnum.Remittance
+                                .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                                 .VoucherType = VoucherTypesEnum.BDAC
                                 .OperatorID = dtAcclosing.Rows(0)("ClosingOperator")
                                 .EntryTime = TimeOfDay
@@ -411,7 +411,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .AuthorisationNode = pCloseNodeId
                             .DenominationFlag = 1
                             .TrnProcessType = TransProcessEnum.AccountClosing
-                            .VoucherTakenFrom = ModuleTypesEnum.Remittance
+                            .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                             .VoucherType = VoucherTypesEnum.BDAC
 
                             .InsertUpdateRecord(DataUpdateEnum.Insert)
@@ -461,7 +461,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                         .AuthorisationNode = pCloseNodeId
                         .DenominationFlag = 1
                         .TrnProcessType = TransProcessEnum.AccountClosing
-                        .VoucherTakenFrom = ModuleTypesEnum.Remittance
+                        .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                         .VoucherType = VoucherTypesEnum.BDAC
                         If .Amount Then
                             .ActualCharge = dblServiceCharges
@@ -511,7 +511,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .AuthorisationNode = pCloseNodeId
                             .DenominationFlag = 1
                             .TrnProcessType = TransProcessEnum.AccountClosing
-                            .VoucherTakenFrom = ModuleTypesEnum.Remittance
+                            .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                             .VoucherType = VoucherTypesEnum.BDAC
 
                             If Me(oBrGradeCharges.PLAcNo) = 2 Then
@@ -558,7 +558,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                         .AuthorisationTime = Now
                         .AuthorisationNode = pCloseNodeId
                         .TrnProcessType = TransProcessEnum.AccountClosing
-                        .VoucherTakenFrom = ModuleTypesEnum.Remittance
+                        .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                         .VoucherType = VoucherTypesEnum.BDAC
 
                         If .Amount Then
@@ -588,7 +588,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .AuthorisationTime = Now
                             .AuthorisationNode = pCloseNodeId
                             .TrnProcessType = TransProcessEnum.AccountClosing
-                            .VoucherTakenFrom = ModuleTypesEnum.Remittance
+                            .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                             .VoucherType = VoucherTypesEnum.BDAC
                             If .Amount Then
                                 strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
@@ -617,7 +617,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                         .AuthorisationTime = Now
                         .AuthorisationNode = pCloseNodeId
                         .TrnProcessType = TransProcessEnum.AccountClosing
-                        .VoucherTakenFrom = ModuleTypesEnum.Remittance
+                        .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                         .VoucherType = VoucherTypesEnum.BDAC
                         If .Amount Then
                             strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
@@ -646,7 +646,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .AuthorisationTime = Now
                             .AuthorisationNode = pCloseNodeId
                             .TrnProcessType = TransProcessEnum.AccountClosing
-                            .VoucherTakenFrom = ModuleTypesEnum.Remittance
+                            .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                             .VoucherType = VoucherTypesEnum.BDAC
                             If .Amount Then
                                 strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
@@ -676,7 +676,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                         .AuthorisationTime = Now
                         .AuthorisationNode = pCloseNodeId
                         .TrnProcessType = TransProcessEnum.AccountClosing
-                        .VoucherTakenFrom = ModuleTypesEnum.Remittance
+                        .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                         .VoucherType = VoucherTypesEnum.BDAC
                         If .Amount Then
                             strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
@@ -705,7 +705,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .AuthorisationTime = Now
                             .AuthorisationNode = pCloseNodeId
                             .TrnProcessType = TransProcessEnum.AccountClosing
-                            .VoucherTakenFrom = ModuleTypesEnum.Remittance
+                            .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                             .VoucherType = VoucherTypesEnum.BDAC
                             If .Amount Then
                                 strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
@@ -739,7 +739,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .AuthorisationNode = pCloseNodeId
                             .DenominationFlag = 1
                             .TrnProcessType = TransProcessEnum.AccountClosing
-                            .VoucherTakenFrom = ModuleTypesEnum.Remittance
+                            .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                             .VoucherType = VoucherTypesEnum.BDAC
 
                             If .Amount Then
@@ -778,7 +778,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                                 .AuthorisationNode = pCloseNodeId
                                 .DenominationFlag = 1
                                 .TrnProcessType = TransProcessEnum.AccountClosing
-                                .VoucherTakenFrom = ModuleTypesEnum.Remittance
+                                .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                                 .VoucherType = VoucherTypesEnum.BDAC
                                 If .Amount Then
                                     strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
@@ -845,7 +845,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .SystemGenerated = 1
                             .DenominationFlag = 1
                             .TrnProcessType = TransProcessEnum.AccountClosing
-                            .VoucherTakenFrom = ModuleTypesEnum.Remittance
+                            .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                             .VoucherType = VoucherTypesEnum.BDAC
                             If .Amount Then
                                 strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
@@ -874,7 +874,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .SystemGenerated = 1
                             .DenominationFlag = 1
                             .TrnProcessType = TransProcessEnum.AccountClosing
-                            .VoucherTakenFrom = ModuleTypesEnum.Remittance
+                            .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                             .VoucherType = VoucherTypesEnum.BDAC
                             If .Amount Then
                                 strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
@@ -914,7 +914,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .SystemGenerated = 1
                             .DenominationFlag = 1
                             .TrnProcessType = TransProcessEnum.AccountClosing
-                            .VoucherTakenFrom = ModuleTypesEnum.Remittance
+                            .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                             .VoucherType = VoucherTypesEnum.BDAC
                             If .Amount Then
                                 strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
@@ -944,7 +944,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .SystemGenerated = 1
                             .DenominationFlag = 1
                             .TrnProcessType = TransProcessEnum.AccountClosing
-                            .VoucherTakenFrom = ModuleTypesEnum.Remittance
+                            .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                             .VoucherType = VoucherTypesEnum.BDAC
                             If .Amount Then
                                 strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
@@ -1007,7 +1007,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .SystemGenerated = 1
                             .DenominationFlag = 1
                             .TrnProcessType = TransProcessEnum.AccountClosing
-                            .VoucherTakenFrom = ModuleTypesEnum.Remittance
+                            .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                             .VoucherType = VoucherTypesEnum.BDAC
                             If .Amount Then
                                 strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
@@ -1030,7 +1030,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .SystemGenerated = 1
                             .DenominationFlag = 1
                             .TrnProcessType = TransProcessEnum.AccountClosing
-                            .VoucherTakenFrom = ModuleTypesEnum.Remittance
+                            .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                             .VoucherType = VoucherTypesEnum.BDAC
                             If .Amount Then
                                 strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
@@ -1084,7 +1084,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                                 .SystemGenerated = 1
                                 .DenominationFlag = 1
                                 .TrnProcessType = TransProcessEnum.AccountClosing
-                                .VoucherTakenFrom = ModuleTypesEnum.Remittance
+                                .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                                 .VoucherType = VoucherTypesEnum.BDAC
 
                                 If .Amount Then
@@ -1109,7 +1109,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                                 .SystemGenerated = 1
                                 .DenominationFlag = 1
                                 .TrnProcessType = TransProcessEnum.AccountClosing
-                                .VoucherTakenFrom = ModuleTypesEnum.Remittance
+                                .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                                 .VoucherType = VoucherTypesEnum.BDAC
                                 If .Amount Then
                                     strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
@@ -1136,7 +1136,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                                         .TrnType = 31
                                         .Particulars = .Particulars & " Charges" & Acno
                                         .VoucherType = VoucherTypesEnum.BISP
-                                        .VoucherTakenFrom = ModuleTypesEnum.Remittance
+                                        .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                                         .InsertUpdateRecord(DataUpdateEnum.Insert)
 
                                     End If
@@ -1173,7 +1173,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .SystemGenerated = 1
                             .DenominationFlag = 1
                             .TrnProcessType = TransProcessEnum.AccountClosing
-                            .VoucherTakenFrom = ModuleTypesEnum.Remittance
+                            .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                             .VoucherType = VoucherTypesEnum.BDAC
 
                             If .Amount Then
@@ -1226,7 +1226,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .SystemGenerated = 1
                             .DenominationFlag = 1
                             .TrnProcessType = TransProcessEnum.AccountClosing
-                            .VoucherTakenFrom = ModuleTypesEnum.Remittance
+                            .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                             .VoucherType = VoucherTypesEnum.BDAC
 
                             If .Amount Then
@@ -1254,7 +1254,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .SystemGenerated = 1
                             .DenominationFlag = 1
                             .TrnProcessType = TransProcessEnum.AccountClosing
-                            .VoucherTakenFrom = ModuleTypesEnum.Remittance
+                            .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                             .VoucherType = VoucherTypesEnum.BDAC
                             If .Amount Then
                                 strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
@@ -1311,7 +1311,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .SystemGenerated = 1
                             .DenominationFlag = 1
                             .TrnProcessType = TransProcessEnum.AccountClosing
-                            .VoucherTakenFrom = ModuleTypesEnum.Remittance
+                            .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                             .VoucherType = VoucherTypesEnum.BDAC
                             If .Amount Then
                                 strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
@@ -1336,7 +1336,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .SystemGenerated = 1
                             .DenominationFlag = 1
                             .TrnProcessType = TransProcessEnum.AccountClosing
-                            .VoucherTakenFrom = ModuleTypesEnum.Remittance
+                            .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                             .VoucherType = VoucherTypesEnum.BDAC
                             If .Amount Then
                                 strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
@@ -1372,7 +1372,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .SystemGenerated = 1
                             .DenominationFlag = 1
                             .TrnProcessType = TransProcessEnum.AccountClosing
-                            .VoucherTakenFrom = ModuleTypesEnum.Remittance
+                            .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                             .VoucherType = VoucherTypesEnum.BDAC
 
                             If .Amount Then
@@ -1396,7 +1396,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .SystemGenerated = 1
                             .DenominationFlag = 1
                             .TrnProcessType = TransProcessEnum.AccountClosing
-                            .VoucherTakenFrom = ModuleTypesEnum.Remittance
+                            .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                             .VoucherType = VoucherTypesEnum.BDAC
                             If .Amount Then
                                 strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
@@ -1451,7 +1451,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .SystemGenerated = 1
                             .DenominationFlag = 1
                             .TrnProcessType = TransProcessEnum.AccountClosing
-                            .VoucherTakenFrom = ModuleTypesEnum.Remittance
+                            .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                             .VoucherType = VoucherTypesEnum.BDAC
                             If .Amount Then
                                 strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
@@ -1475,7 +1475,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .SystemGenerated = 1
                             .DenominationFlag = 1
                             .TrnProcessType = TransProcessEnum.AccountClosing
-                            .VoucherTakenFrom = ModuleTypesEnum.Remittance
+                            .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                             .VoucherType = VoucherTypesEnum.BDAC
                             If .Amount Then
                                 strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"

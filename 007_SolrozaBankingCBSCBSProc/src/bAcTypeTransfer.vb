@@ -495,7 +495,7 @@ Public Class bAcTypeTransfer
                     .SystemGenerated = 1
                     .TrnType = TransactionTypeEnum.Transfer 'U3-6-2005
                     .TrnDate = mDate
-                    .VoucherTakenFrom = ModuleTypesEnum.Deposit
+                    .VoucherTakenFrom = ModuleTypesEnum.DepositModule
                     .VoucherType = VoucherTypesEnum.Transfer
                     .TrnProcessType = TransProcessEnum.PouchedTransaction 'for cash total
 
@@ -542,7 +542,7 @@ Public Class bAcTypeTransfer
                     .SystemGenerated = 1
                     .TrnType = TransactionTypeEnum.Transfer 'U3-6-2005
                     .TrnDate = mDate
-                    .VoucherTakenFrom = ModuleTypesEnum.Deposit
+                    .VoucherTakenFrom = ModuleTypesEnum.DepositModule
                     .VoucherType = VoucherTypesEnum.Transfer
                     .TrnProcessType = TransProcessEnum.PouchedTransaction 'for cash total
 

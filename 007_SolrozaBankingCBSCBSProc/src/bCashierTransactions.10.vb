@@ -266,7 +266,7 @@ Partial Public Class bCashierTransactions
                             .CashierAuto = Auto
                             'VoucherType
                             .VoucherType = iCBSEnums.EnumClass.VoucherTypesEnum.Cashier
-                            .VoucherTakenFrom = iCBSEnums.EnumClass.ModuleTypesEnum.Cashier
+                            .VoucherTakenFrom = iCBSEnums.EnumClass.ModuleTypesEnum.CASHIERMODULE
 
                             If OptionId = 5 Then
                                 .Particulars = "Head Cashier Receive Entry Against Vault A/c# " & objVaultMaster.GLAcNo
@@ -455,7 +455,7 @@ Partial Public Class bCashierTransactions
                 .dlyValueDate = mvarTrnDate
                 .dlyTransactionCode = mvarBranchCode
                 .dlyVoucherType = iCBSEnums.EnumClass.VoucherTypesEnum.Cashier
-                .dlyVoucherTakenFrom = iCBSEnums.EnumClass.ModuleTypesEnum.Cashier
+                .dlyVoucherTakenFrom = iCBSEnums.EnumClass.ModuleTypesEnum.CASHIERMODULE
                 .dlyOperator = mvarCashierID
                 .dlyStatus = iCBSEnums.EnumClass.TransactionStatusEnum.Cash '' 0
                 .dlyAuthorised = iCBSEnums.EnumClass.DailyDailyTransAuthorizationEnum.Authorised '' 1

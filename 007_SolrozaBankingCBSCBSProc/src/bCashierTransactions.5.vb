@@ -67,7 +67,7 @@ Partial Public Class bCashierTransactions
 
                     ' Pay order, demand draft and loan accounts cannot take a multiple
                     ' deposit. Each type adds its own message.
-                    If LAccounts.BaseType = ModuleTypesEnum.Payorder Then
+                    If LAccounts.BaseType = ModuleTypesEnum.PAY_ORDER Then
                         .MErrorStr &= GetBusinessMessage(BusinessResource.CommonResource, "Msg0148") & "|"
                         'Account is a Pay Order Account so Operation is Rejected
                         bResult = False
@@ -78,7 +78,7 @@ Partial Public Class bCashierTransactions
                         'Account is a Demand Draft Account so Operation is Rejected
                         bResult = False
                     End If
-                    If LAccounts.BaseType = ModuleTypesEnum.Loans Then
+                    If LAccounts.BaseType = ModuleTypesEnum.LoanModule Then
                         bResult = False
                         .MErrorStr &= GetBusinessMessage(BusinessResource.CommonResource, "Msg0150") & "|"
                         'Account is a Loan Account so Operation is Rejected
@@ -237,7 +237,7 @@ Partial Public Class bCashierTransactions
                 .AcNo = pAcNo
                 .Amount = pAmount
                 .CrDr = TransactionNatureEnum.Credit
-                .VoucherTakenFrom = ModuleTypesEnum.Deposit
+                .VoucherTakenFrom = ModuleTypesEnum.DepositModule
                 .TrnType = Enums.EnumClass.TransTypesEnum.Utility_Charges
                 .Particulars = "Utility Charges Voucher Against Trans# " & pAuto
                 .VoucherType = VoucherTypesEnum.Others

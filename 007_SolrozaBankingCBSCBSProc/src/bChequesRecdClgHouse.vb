@@ -295,7 +295,7 @@ Public Class bChequesRecdClgHouse
                         .AuthorisationNode = lgEntryNode
                         .AuthorisationTime = Now
                         .VoucherType = 1021
-                        .VoucherTakenFrom = EnumClass.ModuleTypesEnum.Clearing
+                        .VoucherTakenFrom = EnumClass.ModuleTypesEnum.ClearingModule
                         .TrnProcessType = 5          ' AutoTrn
                         Call .InsertUpdateRecord()
                         VoucherGenMsg = String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0282"), RBIClgGLAc, Amount, .TrnAuto) + "|"
@@ -378,7 +378,7 @@ Public Class bChequesRecdClgHouse
                             .AuthorisationNode = NodeID
                             .AuthorisationTime = Now
                             .VoucherType = 1023
-                            .VoucherTakenFrom = EnumClass.ModuleTypesEnum.Clearing
+                            .VoucherTakenFrom = EnumClass.ModuleTypesEnum.ClearingModule
                             Call .InsertUpdateRecord()
                             RaiseEvent NotifyEventMsg(String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0284"), srcGLAc, .TrnAuto, lgServiceBrGL))
                             .TrnAuto = 0

@@ -421,7 +421,7 @@ Partial Public Class bClearingTransactions
                 Particulars = "O/w Clg Through File"
                 TrnType = (ClgTransTypeEnum.Unposted)
                 VoucherType = (VoucherTypesEnum.Cash_Credit_Voucher)
-                VoucherTakenFrom = ModuleTypesEnum.Clearing
+                VoucherTakenFrom = ModuleTypesEnum.ClearingModule
                 ChequeDate = Mid(VarRowData(i), 14, 8)
                 ' Inserts hyphens after the 2nd and 4th characters, turning the 8-digit ddmmyyyy
                 ' value into dd-mm-yyyy.
@@ -498,7 +498,7 @@ Partial Public Class bClearingTransactions
                 ClgBranch = varValdData(5)
                 drawername = varValdData(6)
                 VoucherType = (VoucherTypesEnum.Clearing_Credit)
-                VoucherTakenFrom = ModuleTypesEnum.Cash
+                VoucherTakenFrom = ModuleTypesEnum.CashModule
                 OperatorID = iSpr
                 ' The same user is recorded as both operator and supervisor, and the entry is
                 ' marked authorised at insert time.

@@ -435,7 +435,7 @@ Public Class bCommemoCustIsuueTrn
                 .ActualCharge = pAmt
                 .Particulars = "Commemorative Stock Ho Lost:Acno #" & dblDrAcNo
                 .VoucherType = VoucherTypesEnum.vtCommemoCustIsuueHoLost
-                .VoucherTakenFrom = ModuleTypesEnum.mtCommemorative
+                .VoucherTakenFrom = ModuleTypesEnum.Commemorative
                 ' The auto, scroll and batch numbers are cleared before the insert. The
                 ' message below reads TrnAuto only after the insert has run.
                 .TrnAuto = 0

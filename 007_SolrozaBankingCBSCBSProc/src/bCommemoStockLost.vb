@@ -454,7 +454,7 @@ Public Class bCommemoStockLost
                 .ActualCharge = pAmt
                 .Particulars = "Commemorative Stock Ho Lost:Acno #" & dblDrAcNo
                 .VoucherType = Enums.EnumClass.VoucherTypesEnum.ServiceLogVch
-                .VoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.Commemo
+                .VoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.Commemorative
                 ' The first leg starts with TrnAuto, ScrollID and TDBatchNumber at zero. The
                 ' values left in ScrollID and TDBatchNumber after its insert are copied to the
                 ' credit leg, so both legs share them.
@@ -485,7 +485,7 @@ Public Class bCommemoStockLost
                 .ActualCharge = pAmt
                 .Particulars = "Commemorative Stock Ho Lost:Acno #" & dblCrAcNo
                 .VoucherType = Enums.EnumClass.VoucherTypesEnum.ServiceLogVch
-                .VoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.Commemo
+                .VoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.Commemorative
                 .TrnAuto = 0
                 ' Must be the values captured from the debit leg. Resetting them to zero would
                 ' separate the two legs.
@@ -527,7 +527,7 @@ Public Class bCommemoStockLost
                 .ActualCharge = pAmt
                 .Particulars = "Commemorative Stock Ho Lost:Acno #" & dblDrAcNo
                 .VoucherType = Enums.EnumClass.VoucherTypesEnum.ServiceLogVch
-                .VoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.Commemo
+                .VoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.Commemorative
                 .TrnAuto = 0
                 .ScrollID = 0
                 .TDBatchNumber = 0
@@ -553,7 +553,7 @@ Public Class bCommemoStockLost
                 .ActualCharge = pAmt
                 .Particulars = "Commemorative Stock Ho Lost:Acno #" & dblCrAcNo
                 .VoucherType = Enums.EnumClass.VoucherTypesEnum.ServiceLogVch
-                .VoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.Commemo
+                .VoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.Commemorative
                 .TrnAuto = 0
                 .ScrollID = mlngTrnSetNetRnn
                 .TDBatchNumber = mrstmp

@@ -334,7 +334,7 @@ Partial Public Class bDailyTransactions
             End If
             ' The teller GL check runs only on add or modification from the Teller or Transaction
             ' modules.
-            If (TrnProcessType = TransProcessEnum.Add Or TrnProcessType = TransProcessEnum.Modification) AndAlso (mvarVoucherTakenFrom = ModuleTypesEnum.Teller Or mvarVoucherTakenFrom = ModuleTypesEnum.Transaction) Then
+            If (TrnProcessType = TransProcessEnum.Add Or TrnProcessType = TransProcessEnum.Modification) AndAlso (mvarVoucherTakenFrom = ModuleTypesEnum.TellerVoucher Or mvarVoucherTakenFrom = ModuleTypesEnum.TRANSACTIONMODULE) Then
                 If Not isValidTellerGLEntry() Then
                     Return False
                 End If

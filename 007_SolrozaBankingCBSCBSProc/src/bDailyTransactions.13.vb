@@ -9,7 +9,7 @@ Partial Public Class bDailyTransactions
         Try
             ' Cheque payment and fund transfer vouchers never mark cheque leaves here; the method
             ' returns before any lookup.
-            If Me.VoucherTakenFrom = ModuleTypesEnum.ChequePayment Or Me.VoucherTakenFrom = ModuleTypesEnum.FundTransfer Then Exit Sub
+            If Me.VoucherTakenFrom = ModuleTypesEnum.ChequePayment Or Me.VoucherTakenFrom = ModuleTypesEnum.FundsTransfer Then Exit Sub
 
             Select Case Me.VoucherTakenFrom
                 ' These module types fall through with no cheque or loose-leaf marking at all.

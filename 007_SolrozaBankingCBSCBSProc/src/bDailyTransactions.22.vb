@@ -55,7 +55,7 @@ Partial Public Class bDailyTransactions
             strBaseCurr = gBranchBaseCurrency(mvarBranchCode)
             ' Clearing vouchers are always weighed in the account currency, so no conversion
             ' happens for them.
-            If mvarVoucherTakenFrom = ModuleTypesEnum.Clearing Then
+            If mvarVoucherTakenFrom = ModuleTypesEnum.ClearingModule Then
                 mvarCurrencyCode = acCurrencyCode
             Else
                 If mvarCurrencyCode = "" Then

@@ -131,7 +131,7 @@ Partial Public Class bDailyTransactions
 
                 SystemGenerated = 1
                 VoucherType = VoucherTypesEnum.Inter_Branch_Clearning
-                VoucherTakenFrom = ModuleTypesEnum.Transactions
+                VoucherTakenFrom = ModuleTypesEnum.TRANSACTIONMODULE
                 TrnProcessType = TransProcessEnum.Cheque_Clearing
                 Particulars = GetBusinessMessage(BusinessResource.TransResource, "Trn0402")
                 GenerateInwardClgOverDiffEntry = InsertUpdateRecord(DataUpdateEnum.Insert)
@@ -443,7 +443,7 @@ Partial Public Class bDailyTransactions
                 Me.Amount = pTDSAmount
                 Me.Particulars = GetBusinessMessage(BusinessResource.TransResource, "Trn0413")
                 Me.VoucherType = VoucherTypesEnum.Transfer_Voucher
-                Me.VoucherTakenFrom = ModuleTypesEnum.Other_Payment
+                Me.VoucherTakenFrom = ModuleTypesEnum.OtherPayment
                 Me.TrnProcessType = TransProcessEnum.Cheque_Clearing
                 Me.Status = 0
                 Me.CrDr = TransactionNatureEnum.Transfer_Credit

@@ -25,7 +25,7 @@ Partial Public Class bDailyTransactions
                 iScrollID = CInt(dtBalances.Rows(0)("ScrollID"))
             End If
             'Deleting Tax VchNo 
-            dtBalances = dclsTrn.GetRecByScrollIdAndCrDr(ScrollID, BranchCode, CrDrEnum.Debit, EnumClass.VoucherTypesEnum.Cash, EnumClass.ModuleTypesEnum.eOtherPayments)
+            dtBalances = dclsTrn.GetRecByScrollIdAndCrDr(ScrollID, BranchCode, CrDrEnum.Debit, EnumClass.VoucherTypesEnum.Cash, EnumClass.ModuleTypesEnum.OtherPayment)
 
             ' With no other-payment cash debit in the scroll, the result is False. The
             ' withholding-tax step below still runs, and this flag only reports that no voucher

@@ -340,7 +340,7 @@ Partial Public Class bDailyTransactions
                 ' Accounts must already be set, or this line throws.
                 Accounts.AccountMaster.GetRecord(AcNo, True)
                 If Accounts.AccountMaster.InterestIndDr = 2 Then
-                    If (CrDr >= EnumClass.TransactionNatureEnum.CashVoucher) And (VoucherType = EnumClass.VoucherTypesEnum.LoanInterestCollection) And (VoucherTakenFrom = EnumClass.ModuleTypesEnum.Loan) And (TrnType = 26) Then
+                    If (CrDr >= EnumClass.TransactionNatureEnum.CashVoucher) And (VoucherType = EnumClass.VoucherTypesEnum.LoanInterestCollection) And (VoucherTakenFrom = EnumClass.ModuleTypesEnum.LoanModule) And (TrnType = 26) Then
                         bLoanIntDtls = New bTrnLoanDetails
                         With bLoanIntDtls
                             .Acno = AcNo
@@ -352,7 +352,7 @@ Partial Public Class bDailyTransactions
                             .TrnDate = TrnDate
                             UpdateLoanIntDetails = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                         End With
-                    ElseIf (CrDr >= EnumClass.TransactionNatureEnum.CashVoucher) And (VoucherType = EnumClass.VoucherTypesEnum.CollectionOverDue) And (VoucherTakenFrom = EnumClass.ModuleTypesEnum.Loan) And (TrnType = 26) Then
+                    ElseIf (CrDr >= EnumClass.TransactionNatureEnum.CashVoucher) And (VoucherType = EnumClass.VoucherTypesEnum.CollectionOverDue) And (VoucherTakenFrom = EnumClass.ModuleTypesEnum.LoanModule) And (TrnType = 26) Then
                         bLoanIntDtls = New bTrnLoanDetails
                         With bLoanIntDtls
                             .Acno = AcNo
@@ -364,7 +364,7 @@ Partial Public Class bDailyTransactions
                         End With
                     End If
                 Else
-                    If (VoucherType = EnumClass.VoucherTypesEnum.OtherCreditForLoan) And (VoucherTakenFrom = EnumClass.ModuleTypesEnum.Loan) And (Not TrnType = 26) Then
+                    If (VoucherType = EnumClass.VoucherTypesEnum.OtherCreditForLoan) And (VoucherTakenFrom = EnumClass.ModuleTypesEnum.LoanModule) And (Not TrnType = 26) Then
                         bLoanIntDtls = New bTrnLoanDetails
                         With bLoanIntDtls
                             .Acno = AcNo
@@ -374,7 +374,7 @@ Partial Public Class bDailyTransactions
                             .TrnDate = TrnDate
                             UpdateLoanIntDetails = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                         End With
-                    ElseIf (VoucherType = EnumClass.VoucherTypesEnum.CollectionOverDue) And (VoucherTakenFrom = EnumClass.ModuleTypesEnum.Loan) And (Not TrnType = 26) Then
+                    ElseIf (VoucherType = EnumClass.VoucherTypesEnum.CollectionOverDue) And (VoucherTakenFrom = EnumClass.ModuleTypesEnum.LoanModule) And (Not TrnType = 26) Then
                         bLoanIntDtls = New bTrnLoanDetails
                         With bLoanIntDtls
                             .Acno = AcNo
@@ -387,7 +387,7 @@ Partial Public Class bDailyTransactions
                     End If
                 End If
             Else
-                If (VoucherType = EnumClass.VoucherTypesEnum.OtherCreditForLoan) And (VoucherTakenFrom = EnumClass.ModuleTypesEnum.Loan) And (Not TrnType = 26) Then
+                If (VoucherType = EnumClass.VoucherTypesEnum.OtherCreditForLoan) And (VoucherTakenFrom = EnumClass.ModuleTypesEnum.LoanModule) And (Not TrnType = 26) Then
                     bLoanIntDtls = New bTrnLoanDetails
                     With bLoanIntDtls
                         .Acno = AcNo
@@ -397,7 +397,7 @@ Partial Public Class bDailyTransactions
                         .TrnDate = TrnDate
                         UpdateLoanIntDetails = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                     End With
-                ElseIf (VoucherType = EnumClass.VoucherTypesEnum.CollectionOverDue) And (VoucherTakenFrom = EnumClass.ModuleTypesEnum.Loan) And (Not TrnType = 26) Then
+                ElseIf (VoucherType = EnumClass.VoucherTypesEnum.CollectionOverDue) And (VoucherTakenFrom = EnumClass.ModuleTypesEnum.LoanModule) And (Not TrnType = 26) Then
                     bLoanIntDtls = New bTrnLoanDetails
                     With bLoanIntDtls
                         .Acno = AcNo

@@ -532,7 +532,7 @@ Partial Public Class bDailyTransactions
 
                 ' And binds tighter than Or. Remittance takes the account currency at any process
                 ' type, while negotiated instruments do so only at posting.
-                If (mvarVoucherTakenFrom = Solroza.Banking.CBS.Enums.EnumClass.ModuleTypesEnum.mtRemittance) Or (mvarVoucherTakenFrom = ModuleTypesEnum.mtNegotiatedInstruments _
+                If (mvarVoucherTakenFrom = Solroza.Banking.CBS.Enums.EnumClass.ModuleTypesEnum.RemittanceModule) Or (mvarVoucherTakenFrom = ModuleTypesEnum.mtNegotiatedInstruments _
                             And TrnProcessType = TransProcessEnum.Posting) Then
                     mvarCurrencyCode = sAccountCurrency
 

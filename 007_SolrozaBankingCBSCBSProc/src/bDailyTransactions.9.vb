@@ -43,7 +43,7 @@ Partial Public Class bDailyTransactions
             If mvarVoucherTakenFrom <> EnumClass.ModuleTypesEnum.CurrencyExchange Then
                 ' Remittance and remittance payment vouchers skip the token and charge checks, but
                 ' still get the cheque and voucher-type checks.
-                If mvarVoucherTakenFrom <> EnumClass.ModuleTypesEnum.RemittancePayment And mvarVoucherTakenFrom <> EnumClass.ModuleTypesEnum.Remittance Then
+                If mvarVoucherTakenFrom <> EnumClass.ModuleTypesEnum.RemittancePayment And mvarVoucherTakenFrom <> EnumClass.ModuleTypesEnum.RemittanceModule Then
                     ' A blank token is required by default; only a branch with TokenInputReqd = 0
                     ' waives it.
                     If Trim(TokenID) = "" Then
@@ -245,7 +245,7 @@ wteltevia:
                 ' The teller GL entry is checked only for on-day transactions and passing from the
                 ' STD or Deposit modules.
                 If TrnProcessType = EnumClass.TransProcessEnum.OnDayTransaction Or TrnProcessType = EnumClass.TransProcessEnum.OnDayPassing Then
-                    If mvarVoucherTakenFrom = EnumClass.ModuleTypesEnum.STD Or mvarVoucherTakenFrom = EnumClass.ModuleTypesEnum.Deposit Then
+                    If mvarVoucherTakenFrom = EnumClass.ModuleTypesEnum.STD Or mvarVoucherTakenFrom = EnumClass.ModuleTypesEnum.DepositModule Then
                         If isValidTellerGLEntry() = False Then
                             IsValidDebitsCash = False
                         End If
@@ -269,7 +269,7 @@ wteltevia:
             IsValidDebitsTransfer = True
             BaseType = myAccount.BaseType
             ' The cheque date is checked only for modules outside this list.
-            If VoucherTakenFrom <> EnumClass.ModuleTypesEnum.CashPayment And VoucherTakenFrom <> EnumClass.ModuleTypesEnum.RTGS And VoucherTakenFrom <> EnumClass.ModuleTypesEnum.NEFT And VoucherTakenFrom <> EnumClass.ModuleTypesEnum.Loan And VoucherTakenFrom <> EnumClass.ModuleTypesEnum.FILE_LOAD_TRN And VoucherTakenFrom <> EnumClass.ModuleTypesEnum.ABBA_Trn And VoucherTakenFrom <> EnumClass.ModuleTypesEnum.PIGMY_Trn And VoucherTakenFrom <> EnumClass.ModuleTypesEnum.Funds_Transfer And VoucherTakenFrom <> EnumClass.ModuleTypesEnum.Remittance And VoucherTakenFrom <> EnumClass.ModuleTypesEnum.Investment And VoucherTakenFrom <> EnumClass.ModuleTypesEnum.Bulk_Transfer Then
+            If VoucherTakenFrom <> EnumClass.ModuleTypesEnum.CashPayment And VoucherTakenFrom <> EnumClass.ModuleTypesEnum.RTGS And VoucherTakenFrom <> EnumClass.ModuleTypesEnum.NEFT And VoucherTakenFrom <> EnumClass.ModuleTypesEnum.LoanModule And VoucherTakenFrom <> EnumClass.ModuleTypesEnum.FILE_LOAD_TRN And VoucherTakenFrom <> EnumClass.ModuleTypesEnum.ABBA_Trn And VoucherTakenFrom <> EnumClass.ModuleTypesEnum.PIGMY_Trn And VoucherTakenFrom <> EnumClass.ModuleTypesEnum.FundsTransfer And VoucherTakenFrom <> EnumClass.ModuleTypesEnum.RemittanceModule And VoucherTakenFrom <> EnumClass.ModuleTypesEnum.Investment And VoucherTakenFrom <> EnumClass.ModuleTypesEnum.Bulk_Transfer Then
                 ' Guarantee and SMS alert entries on accounts whose first four digits are 9999
                 ' skip the cheque date check; e.g. account 99990012 gives "9999".
                 If VoucherTakenFrom = EnumClass.ModuleTypesEnum.Guarantee_Trn And CDbl(VB.Left(AcNo, 4)) = 9999 Then

@@ -686,7 +686,7 @@ NoUpdate:
                 myDailyTrn.Authorised = 0
                 myDailyTrn.AuthorisationNode = pTerminalId
                 myDailyTrn.AuthorisationTime = Now
-                myDailyTrn.VoucherTakenFrom = ModuleTypesEnum.Loan
+                myDailyTrn.VoucherTakenFrom = ModuleTypesEnum.LoanModule
                 myDailyTrn.VoucherType = VoucherTypesEnum.Auto
                 myDailyTrn.TrnProcessType = TransProcessEnum.Normal
                 myDailyTrn.DepositNumber = 0

@@ -1618,7 +1618,7 @@ ExitProc:
                     Else
                         .CrDr = Enums.EnumClass.TransactionNatureEnum.tnTransfer
                     End If
-                    .VoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.motDailyTrans
+                    .VoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.DailyTransactions
                     .VoucherType = Enums.EnumClass.VoucherTypesEnum.NormalTJV
                     .BranchCode = BranchCode
                     .OperatorID = Operator_Renamed
@@ -1657,7 +1657,7 @@ ExitProc:
                             .Amount = ChargesAmount
                             .TrnDate = FetchWorkingDate(BranchCode)
                             .TrnType = Enums.EnumClass.TrnTypeEnum.eDebit
-                            .VoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.motDailyTrans
+                            .VoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.DailyTransactions
                             .VoucherType = Enums.EnumClass.VoucherTypesEnum.NormalTJV
                             .BranchCode = BranchCode
                             .OperatorID = Operator_Renamed

@@ -253,7 +253,7 @@ ResumeHere:
                         .TrnDate = WorkingDate
                         .Amount = mIntRow.Item("Amount")
                         .VoucherType = VoucherTypesEnum.Transfer
-                        .VoucherTakenFrom = ModuleTypesEnum.gDailyModule
+                        .VoucherTakenFrom = ModuleTypesEnum.Daily
                         .OperatorID = Operator_Renamed
                         .Supervisor = Operator_Renamed
                         .Authorised = 1
@@ -280,7 +280,7 @@ ResumeHere:
                         .TrnDate = WorkingDate
                         .Amount = mIntRow.Item("Amount")
                         .VoucherType = VoucherTypesEnum.Transfer
-                        .VoucherTakenFrom = ModuleTypesEnum.gDailyModule
+                        .VoucherTakenFrom = ModuleTypesEnum.Daily
                         .OperatorID = Operator_Renamed
                         .Supervisor = Operator_Renamed
                         .Authorised = 1

@@ -258,7 +258,7 @@ Partial Public Class bFDInterest
                         .TrnDate = WorkingDate
                         .Amount = row("Amount")
                         .VoucherType = VoucherTypesEnum.CreditVoucher
-                        .VoucherTakenFrom = ModuleTypesEnum.Account
+                        .VoucherTakenFrom = ModuleTypesEnum.Accounts
                         .OperatorID = Operator_Renamed
                         .Supervisor = Operator_Renamed
                         .Authorised = 1
@@ -288,7 +288,7 @@ Partial Public Class bFDInterest
                         .Amount = row("Amount")
 
                         .VoucherType = VoucherTypesEnum.CreditVoucher
-                        .VoucherTakenFrom = ModuleTypesEnum.Account
+                        .VoucherTakenFrom = ModuleTypesEnum.Accounts
                         .OperatorID = Operator_Renamed
                         .Supervisor = Operator_Renamed
                         .Authorised = 1

@@ -179,7 +179,7 @@ Partial Public Class bFDInterest
                         .TrnDate = Me.WorkingDate
                         .Amount = vCurAmt
                         .VoucherType = EnumClass.VoucherTypesEnum.GeneralVoucher 'Transfer Voucher
-                        .VoucherTakenFrom = EnumClass.ModuleTypesEnum.FD
+                        .VoucherTakenFrom = EnumClass.ModuleTypesEnum.FixedDeposit
                         .OperatorID = Me.Operator_Renamed
                         .Supervisor = Me.Operator_Renamed
                         .Authorised = 1
@@ -234,7 +234,7 @@ Partial Public Class bFDInterest
                                 .TrnDate = Me.WorkingDate
                                 .Amount = pCurAmt
                                 .VoucherType = EnumClass.VoucherTypesEnum.GeneralVoucher ' Transfer Voucher
-                                .VoucherTakenFrom = EnumClass.ModuleTypesEnum.FD
+                                .VoucherTakenFrom = EnumClass.ModuleTypesEnum.FixedDeposit
                                 .OperatorID = Me.Operator_Renamed
                                 .Supervisor = Me.Operator_Renamed
                                 .Authorised = 1
@@ -308,7 +308,7 @@ Partial Public Class bFDInterest
                 .TrnDate = Me.WorkingDate
                 .Amount = pCurAmt
                 .VoucherType = EnumClass.VoucherTypesEnum.GeneralVoucher 'Transfer Voucher
-                .VoucherTakenFrom = EnumClass.ModuleTypesEnum.FD
+                .VoucherTakenFrom = EnumClass.ModuleTypesEnum.FixedDeposit
                 .OperatorID = Me.Operator_Renamed
                 .Supervisor = Me.Operator_Renamed
                 .Authorised = 1
@@ -333,7 +333,7 @@ Partial Public Class bFDInterest
                         .TrnDate = Me.WorkingDate
                         .Amount = pCurAmt
                         .VoucherType = EnumClass.VoucherTypesEnum.GeneralVoucher 'Transfer Voucher
-                        .VoucherTakenFrom = EnumClass.ModuleTypesEnum.FD
+                        .VoucherTakenFrom = EnumClass.ModuleTypesEnum.FixedDeposit
                         .OperatorID = Me.Operator_Renamed
                         .Supervisor = Me.Operator_Renamed
                         .Authorised = 1
@@ -385,7 +385,7 @@ Partial Public Class bFDInterest
                 .TrnDate = Me.WorkingDate
                 .Amount = pCurAmt
                 .VoucherType = EnumClass.VoucherTypesEnum.GeneralVoucher 'Transfer Voucher
-                .VoucherTakenFrom = EnumClass.ModuleTypesEnum.FD
+                .VoucherTakenFrom = EnumClass.ModuleTypesEnum.FixedDeposit
                 .OperatorID = Me.Operator_Renamed
                 .Supervisor = Me.Operator_Renamed
                 .Authorised = 1
@@ -465,7 +465,7 @@ Partial Public Class bFDInterest
                     End If
                 End If
                 .VoucherType = EnumClass.VoucherTypesEnum.GeneralVoucher 'Transfer Voucher
-                .VoucherTakenFrom = EnumClass.ModuleTypesEnum.FD
+                .VoucherTakenFrom = EnumClass.ModuleTypesEnum.FixedDeposit
                 .OperatorID = Me.Operator_Renamed
                 .Supervisor = Me.Operator_Renamed
                 .Authorised = 1

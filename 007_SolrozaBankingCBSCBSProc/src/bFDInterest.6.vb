@@ -81,7 +81,7 @@ Partial Public Class bFDInterest
                     End If
                 End If
                 .dlyVoucherType = Enums.EnumClass.VoucherTypesEnum.Transfer
-                .dlyVoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.TermDeposit
+                .dlyVoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.TermDepositModule
                 .dlyOperator = Operator_Renamed
                 .dlySupervisor = .dlyOperator
                 .dlyAuthorised = Enums.EnumClass.AuthorisationTypeEnum.Authorised

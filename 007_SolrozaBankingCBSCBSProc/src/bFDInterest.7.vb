@@ -81,7 +81,7 @@ Private Function PostForCummPartyApply(ByVal pAcNo As Double, ByVal pCurAmt As D
 
                 .Amount = pCurAmt
                 .VoucherType = VoucherTypesEnum.Transfer
-                .VoucherTakenFrom = ModuleTypesEnum.Deposit
+                .VoucherTakenFrom = ModuleTypesEnum.DepositModule
                 .OperatorID = Operator_Renamed
                 .Supervisor = Operator_Renamed
                 .Authorised = 1
@@ -219,7 +219,7 @@ CreditParty:
                                         .TrnDate = WorkingDate
                                         .Amount = CDec(pPostCurAmt)
                                         .VoucherType = VoucherTypesEnum.Transfer
-                                        .VoucherTakenFrom = ModuleTypesEnum.Deposit
+                                        .VoucherTakenFrom = ModuleTypesEnum.DepositModule
                                         .OperatorID = Operator_Renamed
                                         .Supervisor = Operator_Renamed
                                         .Authorised = 1
@@ -347,7 +347,7 @@ CreditParty:
                                         .TrnDate = WorkingDate
                                         .Amount = System.Math.Abs(pCurAmt)
                                         .VoucherType = VoucherTypesEnum.Transfer
-                                        .VoucherTakenFrom = ModuleTypesEnum.Deposit
+                                        .VoucherTakenFrom = ModuleTypesEnum.DepositModule
                                         .OperatorID = Operator_Renamed
                                         .Supervisor = Operator_Renamed
                                         .Authorised = 1
@@ -382,7 +382,7 @@ CreditParty:
                                         .TrnDate = WorkingDate
                                         .Amount = CDec(pPostCurAmt)
                                         .VoucherType = VoucherTypesEnum.Transfer
-                                        .VoucherTakenFrom = ModuleTypesEnum.Deposit
+                                        .VoucherTakenFrom = ModuleTypesEnum.DepositModule
                                         .OperatorID = Operator_Renamed
                                         .Supervisor = Operator_Renamed
                                         .Authorised = 1
@@ -542,7 +542,7 @@ NextItm:
                             objDailyTrn.AcNo = pAcNo
                             objDailyTrn.DepositNumber = objDeposit.DepositNumber
                             objDailyTrn.TrnDate = WorkingDate
-                            objDailyTrn.VoucherTakenFrom = ModuleTypesEnum.Deposit
+                            objDailyTrn.VoucherTakenFrom = ModuleTypesEnum.DepositModule
                             objDailyTrn.OperatorID = Operator_Renamed
                             objDailyTrn.Supervisor = Operator_Renamed
                             objDailyTrn.BranchCode = pBrCode

@@ -227,7 +227,7 @@ FD:
                         .TrnDate = WorkingDate
                         .Amount = CDec(rsrow("Amount"))
                         .VoucherType = VoucherTypesEnum.Payment
-                        .VoucherTakenFrom = ModuleTypesEnum.Transactions
+                        .VoucherTakenFrom = ModuleTypesEnum.TRANSACTIONMODULE
                         .OperatorID = Operator_Renamed
                         .Supervisor = Operator_Renamed
                         .Authorised = 1
@@ -251,7 +251,7 @@ FD:
                             .TrnDate = WorkingDate
                             .Amount = CDec(rsrow("Amount"))
                             .VoucherType = VoucherTypesEnum.Payment
-                            .VoucherTakenFrom = ModuleTypesEnum.Transactions
+                            .VoucherTakenFrom = ModuleTypesEnum.TRANSACTIONMODULE
                             .OperatorID = Operator_Renamed
                             .Supervisor = Operator_Renamed
                             .Authorised = 1

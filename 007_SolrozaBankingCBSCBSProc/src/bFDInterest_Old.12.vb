@@ -45,7 +45,7 @@ Partial Public Class bFDInterest_Old : Inherits BusinessCommon
                 .TrnDate = WorkingDate
                 .Amount = pCurAmt
                 .VoucherType = VoucherTypesEnum.Others
-                .VoucherTakenFrom = ModuleTypesEnum.TermDeposits
+                .VoucherTakenFrom = ModuleTypesEnum.TermDepositModule
                 .OperatorID = Operator_Renamed
                 .Supervisor = Operator_Renamed
                 .Authorised = 1
@@ -196,7 +196,7 @@ Partial Public Class bFDInterest_Old : Inherits BusinessCommon
                             .TrnDate = WorkingDate
                             .Amount = vDistAmt
                             .VoucherType = VoucherTypesEnum.Others
-                            .VoucherTakenFrom = ModuleTypesEnum.TermDeposits
+                            .VoucherTakenFrom = ModuleTypesEnum.TermDepositModule
                             .OperatorID = Operator_Renamed
                             .Supervisor = Operator_Renamed
                             .Authorised = 1
@@ -282,7 +282,7 @@ NextRecord:
                             .AcNo = pAcNo
                             .DepositNumber = objDeposit.DepositNumber
                             .TrnDate = WorkingDate
-                            .VoucherTakenFrom = ModuleTypesEnum.TermDeposits
+                            .VoucherTakenFrom = ModuleTypesEnum.TermDepositModule
                             .OperatorID = Operator_Renamed
                             .Supervisor = Operator_Renamed
                             .BranchCode = pBrCode

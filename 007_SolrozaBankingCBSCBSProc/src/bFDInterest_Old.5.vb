@@ -195,7 +195,7 @@ Partial Public Class bFDInterest_Old
                         .TrnDate = WorkingDate
                         .Amount = vCurVal
                         .VoucherType = VoucherTypesEnum.Journal
-                        .VoucherTakenFrom = ModuleTypesEnum.DayEnd
+                        .VoucherTakenFrom = ModuleTypesEnum.DayEndProcess
                         .OperatorID = Operator_Renamed
                         .Supervisor = Operator_Renamed
                         .Authorised = BooleanEnum.BYes
@@ -246,7 +246,7 @@ Partial Public Class bFDInterest_Old
                                 .TrnDate = WorkingDate
                                 .Amount = pCurAmt
                                 .VoucherType = VoucherTypesEnum.Journal
-                                .VoucherTakenFrom = ModuleTypesEnum.DayEnd
+                                .VoucherTakenFrom = ModuleTypesEnum.DayEndProcess
                                 .OperatorID = Operator_Renamed
                                 .Supervisor = Operator_Renamed
                                 .Authorised = BooleanEnum.BYes
@@ -336,7 +336,7 @@ Partial Public Class bFDInterest_Old
                 .TrnDate = WorkingDate
                 .Amount = pCurAmt
                 .VoucherType = VoucherTypesEnum.Journal
-                .VoucherTakenFrom = ModuleTypesEnum.DayEnd
+                .VoucherTakenFrom = ModuleTypesEnum.DayEndProcess
                 .OperatorID = Operator_Renamed
                 .Supervisor = Operator_Renamed
                 .Authorised = BooleanEnum.BYes
@@ -359,7 +359,7 @@ Partial Public Class bFDInterest_Old
                         .TrnDate = WorkingDate
                         .Amount = pCurAmt
                         .VoucherType = VoucherTypesEnum.Journal
-                        .VoucherTakenFrom = ModuleTypesEnum.DayEnd
+                        .VoucherTakenFrom = ModuleTypesEnum.DayEndProcess
                         .OperatorID = Operator_Renamed
                         .Supervisor = Operator_Renamed
                         .Authorised = BooleanEnum.BYes
@@ -428,7 +428,7 @@ Partial Public Class bFDInterest_Old
                 .TrnDate = WorkingDate
                 .Amount = pCurAmt
                 .VoucherType = VoucherTypesEnum.Journal
-                .VoucherTakenFrom = ModuleTypesEnum.DayEnd
+                .VoucherTakenFrom = ModuleTypesEnum.DayEndProcess
                 .OperatorID = Operator_Renamed
                 .Supervisor = Operator_Renamed
                 .Authorised = BooleanEnum.BYes
@@ -531,7 +531,7 @@ Partial Public Class bFDInterest_Old
                 .VoucherType = VoucherTypesEnum.Journal
 
 
-                .VoucherTakenFrom = ModuleTypesEnum.DayEnd
+                .VoucherTakenFrom = ModuleTypesEnum.DayEndProcess
                 .OperatorID = Operator_Renamed
                 .Supervisor = Operator_Renamed
                 .Authorised = BooleanEnum.BYes

@@ -95,7 +95,7 @@ Partial Public Class bFDInterest_Old
                 .TrnDate = Me.WorkingDate
                 .Amount = pCurAmt
                 .VoucherType = VoucherTypesEnum.Other
-                .VoucherTakenFrom = ModuleTypesEnum.Deposit
+                .VoucherTakenFrom = ModuleTypesEnum.DepositModule
                 .OperatorID = Me.Operator_Renamed
                 .Supervisor = Me.Operator_Renamed
                 .Authorised = 1
@@ -207,7 +207,7 @@ Partial Public Class bFDInterest_Old
                                 .TrnDate = Me.WorkingDate
                                 .Amount = eCurAmount
                                 .VoucherType = VoucherTypesEnum.Other
-                                .VoucherTakenFrom = ModuleTypesEnum.Deposit
+                                .VoucherTakenFrom = ModuleTypesEnum.DepositModule
                                 .OperatorID = Me.Operator_Renamed
                                 .Supervisor = Me.Operator_Renamed
                                 .Authorised = 1
@@ -323,7 +323,7 @@ Partial Public Class bFDInterest_Old
                                             .TrnDate = Me.WorkingDate
                                             .Amount = Math.Abs(pCurAmt)
                                             .VoucherType = VoucherTypesEnum.Other
-                                            .VoucherTakenFrom = ModuleTypesEnum.Deposit
+                                            .VoucherTakenFrom = ModuleTypesEnum.DepositModule
                                             .OperatorID = Me.Operator_Renamed
                                             .Supervisor = Me.Operator_Renamed
                                             .Authorised = 1
@@ -352,7 +352,7 @@ Partial Public Class bFDInterest_Old
                                             .TrnDate = Me.WorkingDate
                                             .Amount = eCurAmount
                                             .VoucherType = VoucherTypesEnum.Other
-                                            .VoucherTakenFrom = ModuleTypesEnum.Deposit
+                                            .VoucherTakenFrom = ModuleTypesEnum.DepositModule
                                             .OperatorID = Me.Operator_Renamed
                                             .Supervisor = Me.Operator_Renamed
                                             .Authorised = 1
@@ -443,7 +443,7 @@ Partial Public Class bFDInterest_Old
                         objDailyTran.AcNo = pAcNo
                         objDailyTran.DepositNumber = Me.objDeposit.DepositNumber
                         objDailyTran.TrnDate = Me.WorkingDate
-                        objDailyTran.VoucherTakenFrom = ModuleTypesEnum.Deposit
+                        objDailyTran.VoucherTakenFrom = ModuleTypesEnum.DepositModule
                         objDailyTran.OperatorID = Me.Operator_Renamed
                         objDailyTran.Supervisor = Me.Operator_Renamed
                         objDailyTran.BranchCode = pBrCode

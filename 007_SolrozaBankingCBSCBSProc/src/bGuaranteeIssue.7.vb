@@ -81,7 +81,7 @@ Partial Public Class bGuaranteeIssue
                 .Amount = Amount
                 .EntryNode = EntryNode
                 .EntryTime = Now
-                .VoucherTakenFrom = EnumClass.ModuleTypesEnum.ModGuarantee ' added 01-01-08
+                .VoucherTakenFrom = EnumClass.ModuleTypesEnum.BankGuaranteeModule ' added 01-01-08
                 .VoucherType = EnumClass.VoucherTypesEnum.VchTypeContra
                 .PrintImmediate = 1
                 ' TransactionCode is set only here; the customer voucher and the liability
@@ -129,7 +129,7 @@ Partial Public Class bGuaranteeIssue
                 .Amount = Amount
                 .EntryNode = EntryNode
                 .EntryTime = Now
-                .VoucherTakenFrom = EnumClass.ModuleTypesEnum.ModGuarantee ' added 01-01-08
+                .VoucherTakenFrom = EnumClass.ModuleTypesEnum.BankGuaranteeModule ' added 01-01-08
                 .VoucherType = EnumClass.VoucherTypesEnum.VchTypeContra
                 .PrintImmediate = 1
                 .CurrencyCode = Me.pCurrencyCode
@@ -225,7 +225,7 @@ Partial Public Class bGuaranteeIssue
                 .Amount = Amount
                 .EntryNode = EntryNode
                 .EntryTime = Now
-                .VoucherTakenFrom = EnumClass.ModuleTypesEnum.ModGuarantee ' added 01-01-08
+                .VoucherTakenFrom = EnumClass.ModuleTypesEnum.BankGuaranteeModule ' added 01-01-08
                 .VoucherType = EnumClass.VoucherTypesEnum.VchTypeContra
                 .PrintImmediate = 1
                 ' As in the invoke posting, this TransactionCode carries over to the customer
@@ -268,7 +268,7 @@ Partial Public Class bGuaranteeIssue
                 .Amount = Amount
                 .EntryNode = EntryNode
                 .EntryTime = Now
-                .VoucherTakenFrom = EnumClass.ModuleTypesEnum.ModGuarantee ' added 01-01-08
+                .VoucherTakenFrom = EnumClass.ModuleTypesEnum.BankGuaranteeModule ' added 01-01-08
                 .VoucherType = EnumClass.VoucherTypesEnum.VchTypeContra
                 .PrintImmediate = 1
                 .CurrencyCode = Me.pCurrencyCode

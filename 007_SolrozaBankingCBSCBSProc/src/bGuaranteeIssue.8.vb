@@ -89,7 +89,7 @@ Partial Public Class bGuaranteeIssue
                 .Amount = Amount
                 .EntryNode = EntryNode
                 .EntryTime = Now
-                .VoucherTakenFrom = ModuleTypesEnum.BankGuarantee
+                .VoucherTakenFrom = ModuleTypesEnum.BankGuaranteeModule
                 .VoucherType = VoucherTypesEnum.Savings
                 .PrintImmediate = 1
                 .TransactionCode = .BranchCode
@@ -149,7 +149,7 @@ Partial Public Class bGuaranteeIssue
                 .Amount = Amount
                 .EntryNode = EntryNode
                 .EntryTime = Now
-                .VoucherTakenFrom = ModuleTypesEnum.BankGuarantee
+                .VoucherTakenFrom = ModuleTypesEnum.BankGuaranteeModule
                 .VoucherType = VoucherTypesEnum.Savings
                 .PrintImmediate = 1
                 .CurrencyCode = pCurrencyCode
@@ -193,7 +193,7 @@ Partial Public Class bGuaranteeIssue
                     .Amount = CancelCharges
                     .EntryNode = EntryNode
                     .EntryTime = Now
-                    .VoucherTakenFrom = ModuleTypesEnum.BankGuarantee
+                    .VoucherTakenFrom = ModuleTypesEnum.BankGuaranteeModule
                     .VoucherType = VoucherTypesEnum.Savings
                     .PrintImmediate = 1
                     .TransactionCode = .BranchCode
@@ -229,7 +229,7 @@ Partial Public Class bGuaranteeIssue
                     .Amount = objBgDtls.CancelCharges
                     .EntryNode = EntryNode
                     .EntryTime = Now
-                    .VoucherTakenFrom = ModuleTypesEnum.BankGuarantee
+                    .VoucherTakenFrom = ModuleTypesEnum.BankGuaranteeModule
                     .VoucherType = VoucherTypesEnum.Savings
                     .PrintImmediate = 1
                     .CurrencyCode = pCurrencyCode
@@ -283,7 +283,7 @@ ChargesDone:
                     .Amount = ObjDep.DepositAmount
                     .EntryNode = EntryNode
                     .EntryTime = Now
-                    .VoucherTakenFrom = ModuleTypesEnum.BankGuarantee
+                    .VoucherTakenFrom = ModuleTypesEnum.BankGuaranteeModule
                     .VoucherType = VoucherTypesEnum.Savings
                     .PrintImmediate = 1
                     .TransactionCode = .BranchCode
@@ -326,7 +326,7 @@ ChargesDone:
                     .Amount = ObjDep.DepositAmount
                     .EntryNode = EntryNode
                     .EntryTime = Now
-                    .VoucherTakenFrom = ModuleTypesEnum.BankGuarantee
+                    .VoucherTakenFrom = ModuleTypesEnum.BankGuaranteeModule
                     ' The deposit leg is posted as a fixed-deposit voucher carrying the deposit
                     ' number set above, while the other legs are savings vouchers.
                     .VoucherType = VoucherTypesEnum.FixedDeposit
@@ -423,7 +423,7 @@ ChargesDone:
                     End If
                     .EntryNode = EntryNode
                     .EntryTime = Now
-                    .VoucherTakenFrom = ModuleTypesEnum.BankGuarantee
+                    .VoucherTakenFrom = ModuleTypesEnum.BankGuaranteeModule
                     .VoucherType = VoucherTypesEnum.Savings
                     .PrintImmediate = 1
                     .TransactionCode = .BranchCode
@@ -532,7 +532,7 @@ ChargesDone:
                     .Amount = Amount
                     .EntryNode = EntryNode
                     .EntryTime = Now
-                    .VoucherTakenFrom = ModuleTypesEnum.BankGuarantee
+                    .VoucherTakenFrom = ModuleTypesEnum.BankGuaranteeModule
                     .VoucherType = VoucherTypesEnum.Savings
                     .PrintImmediate = 1
                     .CurrencyCode = pCurrencyCode

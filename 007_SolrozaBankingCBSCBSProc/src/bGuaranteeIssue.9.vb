@@ -312,7 +312,7 @@ Partial Public Class bGuaranteeIssue
                     .OperatorID = Operator_Renamed
                     .Supervisor = Supervisor
                     .Amount = pComm
-                    .VoucherTakenFrom = ModuleTypesEnum.Guarantee
+                    .VoucherTakenFrom = ModuleTypesEnum.BankGuaranteeModule
                     .VoucherType = VoucherTypesEnum.Payment
                     .EntryNode = EntryNode
                     .EntryTime = DateTime.Now

@@ -64,7 +64,7 @@ Partial Public Class bibc
                 .Supervisor = Operator_Renamed
                 .BranchCode = BranchCode
                 .RefNo = ibcnumber
-                .VoucherTakenFrom = ModuleTypesEnum.VTIBC
+                .VoucherTakenFrom = ModuleTypesEnum.enuIBC
                 .VoucherType = VoucherTypesEnum.VTIBCRealisation
                 ' Each call draws a new token number from the running-number sequence, even if
                 ' validation or the insert then fails.
@@ -294,7 +294,7 @@ Partial Public Class bibc
                 .AuthorisationTime = Now
                 .LedgerNumber = mLedger
                 .VoucherNumber = 1
-                .VoucherTakenFrom = ModuleTypesEnum.VTAccounts
+                .VoucherTakenFrom = ModuleTypesEnum.Accounts
                 .VoucherType = VoucherTypesEnum.VTLetterOfCreditAcCancel
                 .TrnProcessType = TransProcessEnum.Batch
                 .DepositNumber = 0

@@ -137,7 +137,7 @@ Partial Public Class bIntApply
                 End If
             
                 .VoucherType = vnDTVchType
-                .VoucherTakenFrom = ModuleTypesEnum.TermDeposits
+                .VoucherTakenFrom = ModuleTypesEnum.TermDepositModule
             
                 .EntryNode = mvarEntryNode
                 ' Today carries no time of day. Entry and authorisation use the same node and

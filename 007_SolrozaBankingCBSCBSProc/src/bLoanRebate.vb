@@ -237,7 +237,7 @@ Public Class bLoanRebate
 				.TrnDate = mvarCalcDate
 				.CrDr = mCrDR
 				.AcType = gAccountType(mAcno)
-				.TrnType = ModuleTypesEnum.Loans
+				.TrnType = ModuleTypesEnum.LoanModule
 				.Particulars = mParticulars
 				.EntryNode = mTerminalId
 				' The voucher is posted already authorised, with the rebate's operator also

@@ -1387,7 +1387,7 @@ Public Class bLocker
             POBO.CrDr = TransactionNatureEnum.eDebit
             POBO.TrnType = 3
             POBO.Particulars = "Locker Rent Appropriation GL Voucher For A/c " & Acno & "  (" & LockerType & "-" & LockerNumber & ")"
-            POBO.VoucherTakenFrom = ModuleTypesEnum.eLocker
+            POBO.VoucherTakenFrom = ModuleTypesEnum.Locker
             POBO.VoucherType = VoucherTypesEnum.eGeneralVoucher
             POBO.TrnProcessType = TransProcessEnum.eSystemGenerated
             POBO.Authorised = 1

@@ -56,7 +56,7 @@ Partial Public Class bNpaCal
                     .Amount = pIntProvAmt
                     .AcType = gAccountType(NpaIntCrAc)
                     .VoucherType = VoucherTypesEnum.Transfer
-                    .VoucherTakenFrom = ModuleTypesEnum.DayEnd
+                    .VoucherTakenFrom = ModuleTypesEnum.DayEndProcess
                     If pIsRevVch = True Then
                         .Particulars = "NPA Interest Provision Reversal Against A/c# " & pAcno
                     Else
@@ -109,7 +109,7 @@ Partial Public Class bNpaCal
                         .Particulars = "NPA Principal Provision Against A/c# " & pAcno
                     End If
                     .VoucherType = VoucherTypesEnum.Transfer
-                    .VoucherTakenFrom = ModuleTypesEnum.DayEnd
+                    .VoucherTakenFrom = ModuleTypesEnum.DayEndProcess
                     .OperatorID = pOpr
                     .EntryNode = pNode
                     .Supervisor = pOpr
@@ -298,7 +298,7 @@ ExitProc:
                     .Particulars = "Int7 Interest Party Effect"
                     .CrDr = TransactionNatureEnum.Debit
                     .VoucherType = VoucherTypesEnum.Int7Effect
-                    .VoucherTakenFrom = ModuleTypesEnum.DayEnd
+                    .VoucherTakenFrom = ModuleTypesEnum.DayEndProcess
                     .OperatorID = pOpr
                     .Supervisor = pOpr
                     .EntryNode = pEntryNode
@@ -322,7 +322,7 @@ ExitProc:
                                 .CrDr = TransactionNatureEnum.Debit
                                 .TrnType = 26
                                 .VoucherType = VoucherTypesEnum.Transfer
-                                .VoucherTakenFrom = ModuleTypesEnum.DayEnd
+                                .VoucherTakenFrom = ModuleTypesEnum.DayEndProcess
                                 .Particulars = "Application for Ind7 Int Payable A/c Against Party A/c# " & pAcno
                                 .Amount = pIntInd7Amt
                                 .TrnProcessType = TransProcessEnum.DayEndProcess
@@ -437,7 +437,7 @@ ExitProc:
                         .Amount = mIntProvAmt
                         .AcType = gAccountType(NpaIntCrAc)
                         .VoucherType = VoucherTypesEnum.Transfer
-                        .VoucherTakenFrom = ModuleTypesEnum.DayEnd
+                        .VoucherTakenFrom = ModuleTypesEnum.DayEndProcess
                         If IsReversed Then
                             .Particulars = "NPA Interest Provision Reversal Against A/c# " & mAcNo
                         Else
@@ -484,7 +484,7 @@ ExitProc:
                             .Particulars = "NPA Principal Provision Against A/c# " & mAcNo
                         End If
                         .VoucherType = VoucherTypesEnum.Transfer
-                        .VoucherTakenFrom = ModuleTypesEnum.DayEnd
+                        .VoucherTakenFrom = ModuleTypesEnum.DayEndProcess
                         .OperatorID = pOpr
                         .EntryNode = pNode
                         .Supervisor = pOpr

@@ -969,7 +969,7 @@ ExitSub:
                 .SystemGenerated = 1
                 .DenominationFlag = 1
                 .VoucherType = EnumClass.VoucherTypesEnum.enVoucher
-                .VoucherTakenFrom = EnumClass.ModuleTypesEnum.enAccounts
+                .VoucherTakenFrom = EnumClass.ModuleTypesEnum.Accounts
                 .Amount = CType(pIntAmt, Decimal)
                 .TrnDate = pWrkDt
                 .Authorised = 1
@@ -979,7 +979,7 @@ ExitSub:
                 .TrnType = EnumClass.TransactionNatureEnum.enAssetDebit
                 .AcNo = pIntRecGlAc
                 .VoucherType = EnumClass.VoucherTypesEnum.enVoucher
-                .VoucherTakenFrom = EnumClass.ModuleTypesEnum.enAccounts
+                .VoucherTakenFrom = EnumClass.ModuleTypesEnum.Accounts
                 .Amount = CType(pIntAmt, Decimal)
                 .TrnDate = pWrkDt
                 .SystemGenerated = 1

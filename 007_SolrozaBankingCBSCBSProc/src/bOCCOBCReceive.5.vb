@@ -92,10 +92,10 @@ Partial Public Class bOCCOBCReceive
                 ' ReceiveBy 0 posts a credit voucher and any other value posts a debit voucher.
                 ' The source module is outward clearing either way.
                 If ReceiveBy = 0 Then
-                    .VoucherTakenFrom = ModuleTypesEnum.TakenFromOutwardClearing
+                    .VoucherTakenFrom = ModuleTypesEnum.OutwardClearing
                     .VoucherType = VoucherTypesEnum.CreditVouchers
                 Else
-                    .VoucherTakenFrom = ModuleTypesEnum.TakenFromOutwardClearing
+                    .VoucherTakenFrom = ModuleTypesEnum.OutwardClearing
                     .VoucherType = VoucherTypesEnum.DebitVouchers
                 End If
 

@@ -60,7 +60,7 @@ Partial Public Class bRemitTransaction
                                 .Particulars = CStr(DraftCode) & " : " & InstrumentAlpha & CStr(InstrumentNumber) & " : DD Revalue - DD Charges Dr"
                                 .CrDr = CType(IIf(ChargeDebitBy = 0, 4, 6), EnumClass.TransactionNatureEnum)
 
-                                .VoucherTakenFrom = EnumClass.ModuleTypesEnum.Remittance
+                                .VoucherTakenFrom = EnumClass.ModuleTypesEnum.RemittanceModule
                                 .VoucherType = EnumClass.VoucherTypesEnum.Cash
 
                             End If
@@ -92,7 +92,7 @@ Partial Public Class bRemitTransaction
                                 DbAmount = Me.ChargeAmount
                                 .CrDr = CType(IIf(ChargeDebitBy = 0, 1, 3), EnumClass.TransactionNatureEnum)
 
-                                .VoucherTakenFrom = EnumClass.ModuleTypesEnum.Remittance
+                                .VoucherTakenFrom = EnumClass.ModuleTypesEnum.RemittanceModule
                                 .VoucherType = EnumClass.VoucherTypesEnum.Transfer
 
                             End If

@@ -366,7 +366,7 @@ Partial Public Class bStandingInstruction
                             bDailyTrans.Supervisor = UserId
                             bDailyTrans.TrnType = TransactionTypesEnum.ttfTransfer
                             bDailyTrans.SystemGenerated = 1
-                            bDailyTrans.VoucherTakenFrom = ModuleTypesEnum.mstSI
+                            bDailyTrans.VoucherTakenFrom = ModuleTypesEnum.SI
                             bDailyTrans.BranchCode = rowSI("BranchCode")
                             bDailyTrans.TrnProcessType = TransProcessEnum.tpfSI
                             If BaseType = BaseTypeEnum.bstDeposit And bDailyTrans.Accounts.AccountType.SchemeNature = "D" Then

@@ -25,7 +25,7 @@ Partial Public Class uCleringTransactions
                 .TrnType = TrnType
                 .Amount = pChgAmt
                 .VoucherType = VoucherTypesEnum.vbTransferDebit
-                .VoucherTakenFrom = ModuleTypesEnum.vbPigmy
+                .VoucherTakenFrom = ModuleTypesEnum.Pigmy
                 .ChequeDate = ChequeDate
                 .ChequeNumber = 0
                 .CrDr = TransactionNatureEnum.AccountReceivableDebit

@@ -401,7 +401,7 @@ LABBEL:
                             End With
                         End If
 
-                        If (mvarVoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.enuClearing Or mvarVoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.enuBills) And (mvarVoucherType = Enums.EnumClass.VoucherTypesEnum.vtCreditBILLSBOBC Or mvarVoucherType = Enums.EnumClass.VoucherTypesEnum.vtPayment) Then
+                        If (mvarVoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.ClearingModule Or mvarVoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.enuBills) And (mvarVoucherType = Enums.EnumClass.VoucherTypesEnum.vtCreditBILLSBOBC Or mvarVoucherType = Enums.EnumClass.VoucherTypesEnum.vtPayment) Then
 
                             oCCRec = New bOCCOBCReceive
                             With oCCRec

@@ -82,7 +82,7 @@ Partial Public Class uCleringTransactions
                         .VoucherType = 1
                     End If
 
-                    .VoucherTakenFrom = ModuleTypesEnum.Clearing
+                    .VoucherTakenFrom = ModuleTypesEnum.ClearingModule
                     .TrnType = 25
 
                     .CrDr = 5
@@ -254,7 +254,7 @@ Partial Public Class uCleringTransactions
                         .VoucherType = 1 'VoucherTypesEnum.Debit
                     End If
 
-                    .VoucherTakenFrom = ModuleTypesEnum.Clearing
+                    .VoucherTakenFrom = ModuleTypesEnum.ClearingModule
 
                     .TrnType = 15
                     .CrDr = 6
@@ -391,7 +391,7 @@ Partial Public Class uCleringTransactions
                         .AcNo = OGLACcity
                         .Amount = crTotalRtnClgAmt
                         .VoucherType = VoucherTypesEnum.Debit
-                        .VoucherTakenFrom = ModuleTypesEnum.Clearing
+                        .VoucherTakenFrom = ModuleTypesEnum.ClearingModule
                         .TrnType = TrnTypesEnum.CashPayment
                         .CrDr = 2
 
@@ -450,7 +450,7 @@ Partial Public Class uCleringTransactions
                 ' value that cannot convert to a number throws and is rethrown through LANVOVEXError.
                 .Amount = crTotalRtnChgAmt
                 .VoucherType = VoucherTypesEnum.Debit
-                .VoucherTakenFrom = ModuleTypesEnum.Clearing
+                .VoucherTakenFrom = ModuleTypesEnum.ClearingModule
                 .TrnType = 15
                 .CrDr = 3
 

@@ -174,7 +174,7 @@ LANVOVEXExit:
             ' Set on this instance before the account and debit checks below, which run against
             ' the instance's properties.
             VoucherType = EnumClass.VoucherTypesEnum.CASH
-            VoucherTakenFrom = EnumClass.ModuleTypesEnum.Cashier
+            VoucherTakenFrom = EnumClass.ModuleTypesEnum.CASHIERMODULE
             CrDr = EnumClass.TransactionNatureEnum.Debit
             ErrorStr = ""
 

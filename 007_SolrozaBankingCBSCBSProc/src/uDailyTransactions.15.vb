@@ -221,7 +221,7 @@ Partial Public Class uDailyTransactions
                 ochgDailyTr.Particulars &= ",against Trans# " & pAgstAutoNo
             End If
             ochgDailyTr.VoucherType = VoucherTypesEnum.Transfer
-            ochgDailyTr.VoucherTakenFrom = ModuleTypesEnum.DailyTransaction
+            ochgDailyTr.VoucherTakenFrom = ModuleTypesEnum.DailyTransactions
             ochgDailyTr.TrnProcessType = TransProcessEnum.Transfer
             ochgDailyTr.Status = 0
             ochgDailyTr.DenominationFlag = 1

@@ -496,7 +496,7 @@ Exit_fun:
             EntryNode = lgEntryNode
             Operator_Renamed = lgOpr
             VoucherType = VoucherTypesEnum.vtOthers
-            VoucherTakenFrom = ModuleTypesEnum.mdlTransaction
+            VoucherTakenFrom = ModuleTypesEnum.TRANSACTIONMODULE
             ' ValueDate carries the back-dated effective date, while TrnDate is always today's
             ' working date.
             ValueDate = vNewEffectiveDate

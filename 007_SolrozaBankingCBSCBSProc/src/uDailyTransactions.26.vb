@@ -39,7 +39,7 @@ Partial Public Class uDailyTransactions
             '           each of the linked journal entry record is same as the Else part of the Block as the
             '           case for Journal entry with Cash part also is same
 
-            If BranchCode <> TransactionCode And VoucherType = VoucherTypesEnum.CashOBLoanEntry And VoucherTakenFrom = ModuleTypesEnum.Loans And GetBankNature() <> BankNatureEnum.Investment And GetBankNature() <> BankNatureEnum.Bank_Union_Cooporative Then
+            If BranchCode <> TransactionCode And VoucherType = VoucherTypesEnum.CashOBLoanEntry And VoucherTakenFrom = ModuleTypesEnum.LoanModule And GetBankNature() <> BankNatureEnum.Investment And GetBankNature() <> BankNatureEnum.Bank_Union_Cooporative Then
 
                 ' This path runs only when BranchCode differs from TransactionCode and the bank
                 ' nature is neither Investment nor Bank_Union_Cooporative. Each linked journal row

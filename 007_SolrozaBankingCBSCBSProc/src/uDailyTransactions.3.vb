@@ -159,7 +159,7 @@ Partial Public Class uDailyTransactions
                             GetUtilityDetails(dt)
                         End If
 
-                        If VoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.ModuleOtherPayment Then
+                        If VoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.OtherPayment Then
                             If OtherPayment Is Nothing Then OtherPayment = New bTrnOthPayment
                             OtherPayment.GetRecord(AutoID, TrnDate, BranchCode)
                         End If
@@ -224,8 +224,8 @@ Partial Public Class uDailyTransactions
             ' even when one is already set. A term-deposit voucher gets one only if it is an
             ' FDR interest payment with no batch number yet. All other term-deposit vouchers
             ' keep their current number.
-            If mvarVoucherTakenFrom <> Enums.EnumClass.ModuleTypesEnum.ModuleTermDeposits Or _
-               (mvarVoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.ModuleTermDeposits And _
+            If mvarVoucherTakenFrom <> Enums.EnumClass.ModuleTypesEnum.TermDepositModule Or _
+               (mvarVoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.TermDepositModule And _
                mvarVoucherType = Enums.EnumClass.VoucherTypesEnum.FDRInterestPayment And mvarTDBatchNumber = 0) Then
 
                 mvarTDBatchNumber = RN.NextNumber(Enums.EnumClass.RunningNumbersEnum.RunningNumbers_TD_BatchTransaction)

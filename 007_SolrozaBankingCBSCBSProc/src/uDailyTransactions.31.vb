@@ -161,7 +161,7 @@ Partial Public Class uDailyTransactions
                         Me.ScrollID = pScrollId
                         Me.TrnProcessType = EnumClass.TransProcessEnum.CBS_CashBookTrans
                         Me.SystemGenerated = 1
-                        Me.VoucherTakenFrom = EnumClass.ModuleTypesEnum.Clearing
+                        Me.VoucherTakenFrom = EnumClass.ModuleTypesEnum.ClearingModule
                         Me.VoucherType = EnumClass.VoucherTypesEnum.Basic
                         If Me.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert) Then
                             RaiseEvent NotifyEventMsg(String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0525"), _

@@ -35,7 +35,7 @@ Partial Public Class uDailyTransactions
                 .CrDr = EnumClass.CrDrEnum.Credit
                 .TrnType = EnumClass.TrxType.Cash
                 .VoucherType = EnumClass.VoucherTypesEnum.GeneralCharges
-                .VoucherTakenFrom = EnumClass.ModuleTypesEnum.Loans
+                .VoucherTakenFrom = EnumClass.ModuleTypesEnum.LoanModule
                 .OperatorID = Supervisor
                 .EntryNode = vNodeId
                 .Supervisor = Supervisor
@@ -105,7 +105,7 @@ Partial Public Class uDailyTransactions
                     .CrDr = EnumClass.CrDrEnum.Credit
                     .TrnType = EnumClass.TrxType.Cash
                     .VoucherType = EnumClass.VoucherTypesEnum.GeneralCharges
-                    .VoucherTakenFrom = EnumClass.ModuleTypesEnum.Loans
+                    .VoucherTakenFrom = EnumClass.ModuleTypesEnum.LoanModule
                     .OperatorID = Supervisor
                     .EntryNode = vNodeId
                     .Supervisor = Supervisor
@@ -145,7 +145,7 @@ Partial Public Class uDailyTransactions
                     .CrDr = EnumClass.CrDrEnum.Credit
                     .TrnType = EnumClass.TrxType.Cash
                     .VoucherType = EnumClass.VoucherTypesEnum.GeneralCharges
-                    .VoucherTakenFrom = EnumClass.ModuleTypesEnum.Loans
+                    .VoucherTakenFrom = EnumClass.ModuleTypesEnum.LoanModule
                     .OperatorID = Supervisor
                     .EntryNode = vNodeId
                     .Supervisor = Supervisor

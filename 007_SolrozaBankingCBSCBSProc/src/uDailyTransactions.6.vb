@@ -209,7 +209,7 @@ Partial Public Class uDailyTransactions
                                 ' or debit natures and fails for any other nature. Natures other
                                 ' than 1 and 5 fail.
                                 Case VoucherTypesEnum.Cash
-                                    If VoucherTakenFrom <> ModuleTypesEnum.Clearing Then
+                                    If VoucherTakenFrom <> ModuleTypesEnum.ClearingModule Then
                                         If .GLPL.AccountNature = 5 Then
                                             If CrDr = TransactionNatureEnum.TransferCredit Or CrDr = TransactionNatureEnum.CreditTransaction Then
                                                 WarningMessages = WarningMessages & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0043") & "|"

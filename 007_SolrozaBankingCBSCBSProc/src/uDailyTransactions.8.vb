@@ -158,7 +158,7 @@ Partial Public Class uDailyTransactions
             tBaseType = Accounts.BaseType
             ' Transfers from these modules skip the cheque-date check: 1022, cash withdrawal, 171,
             ' loan disbursal, 301 and pay-order cancel.
-            If VoucherTakenFrom <> 1022 And VoucherTakenFrom <> ModuleTypesEnum.gCashWithDrawal And VoucherTakenFrom <> 171 And VoucherTakenFrom <> ModuleTypesEnum.gLoanDisburse And VoucherTakenFrom <> 301 And VoucherTakenFrom <> ModuleTypesEnum.gPayOrderCancel Then
+            If VoucherTakenFrom <> 1022 And VoucherTakenFrom <> ModuleTypesEnum.CashWithDraw And VoucherTakenFrom <> 171 And VoucherTakenFrom <> ModuleTypesEnum.LoanDisbursement And VoucherTakenFrom <> 301 And VoucherTakenFrom <> ModuleTypesEnum.gPayOrderCancel Then
                 If IsValidChequeDate() = False Then IsValidMain = False
             End If
 

@@ -309,7 +309,7 @@ Partial Public Class uDailyTransactions
     Public Sub UpdateCreditClearing(ByRef UpdateMode As DataUpdateEnum, Optional ByVal pOrgAcNo As Double = 0)
         Dim blnRetCode As Boolean
         Try
-            If CrDr = TransactionNatureEnum.ClearingIn And (VoucherTakenFrom = ModuleTypesEnum.ClearingVoucherWithUpdation Or VoucherTakenFrom = ModuleTypesEnum.Clearing Or VoucherTakenFrom = ModuleTypesEnum.PAY_ORDER Or VoucherType = VoucherTypesEnum.PayOrderCancel Or VoucherType = VoucherTypesEnum.PayOrderPayment Or VoucherType = VoucherTypesEnum.DDCancel) Then
+            If CrDr = TransactionNatureEnum.ClearingIn And (VoucherTakenFrom = ModuleTypesEnum.ClearingVoucherWithUpdation Or VoucherTakenFrom = ModuleTypesEnum.ClearingModule Or VoucherTakenFrom = ModuleTypesEnum.PAY_ORDER Or VoucherType = VoucherTypesEnum.PayOrderCancel Or VoucherType = VoucherTypesEnum.PayOrderPayment Or VoucherType = VoucherTypesEnum.DDCancel) Then
                 If (TrnProcessType = TransProcessEnum.RealTransaction Or TrnProcessType = TransProcessEnum.Simulator Or TrnProcessType = TransProcessEnum.AutoBooking) And PostOffLine = False Then
                     If ClearingDetails Is Nothing Then
                         ClearingDetails = New bTrnClgDetails

@@ -10,7 +10,7 @@ Partial Public Class dDailytransactions
                                            ByVal pTrnActualTime As Object, ByVal pBankName As String, ByRef poutErrMsg As String, _
                                            ByRef poutReasonInd As Integer, ByRef cnSP As Common.DbConnection, _
                                            ByRef objBeginTrnObj As Common.DbTransaction, _
-                                           Optional ByVal pVchTakenFrom As ModuleTypesEnum = ModuleTypesEnum.mGLTrans) As Boolean
+                                           Optional ByVal pVchTakenFrom As ModuleTypesEnum = ModuleTypesEnum.GLTransactions) As Boolean
         Dim cnCommand As Common.DbCommand
         Dim cnConnection As Common.DbConnection = Nothing
         Dim lintBankNature As Short = getBankNature()

@@ -55,7 +55,7 @@ Partial Public Class dDailytransactions
 
             ' This is checked before a connection is opened, so a missing debit account fails
             ' without writing anything.
-            If pobjDB.dlyVoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.FundTransfer Or pobjDB.dlyVoucherTakenFrom = 1092 Then
+            If pobjDB.dlyVoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.FundsTransfer Or pobjDB.dlyVoucherTakenFrom = 1092 Then
                 If pobjDB.dblFundsTrfDebitAcno = 0 Then
                     pobjDB.ErrorStr = "To Account No not set"
                     Return False
@@ -306,7 +306,7 @@ NoInter:
 
             ' Every path above leaves dlyVoucherTakenFrom at the caller's source, so this matches
             ' the check at the start.
-            If pobjDB.dlyVoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.FundTransfer Or pobjDB.dlyVoucherTakenFrom = 1092 Then
+            If pobjDB.dlyVoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.FundsTransfer Or pobjDB.dlyVoucherTakenFrom = 1092 Then
                 If pobjDB.dblFundsTrfDebitAcno <> 0 Then
                     With pobjDB
                         ' The debit leg posts at the posting branch in the same batch. Currency
