@@ -850,7 +850,6 @@ Public Class EnumClass
         PNB
         BankNatureIMF
         BankNatureJMCUB
-        BankNatureNBFC
         BankNatureHFC
         enmPlainVanila
         enmNonCBS
@@ -858,12 +857,8 @@ Public Class EnumClass
         az_Small_Finance_Bank
         std_Bank_XOX_
         az_Payment_Bank
-        eCooperativeBank
         eNormalBank
-        RRB
         PrimaryAgriculturalCoOpBank
-        Commercial
-        UrbanCoopBank
         DistrictCoopBank
         NABard
         NABardFCI
@@ -878,14 +873,11 @@ Public Class EnumClass
         UrbanCooperativeBank
         RegionalRuralBank
         CBC
-        Regional
         Nepal
         CoopSanchayanPatra
         Exporter
-        Cooperative
         Goa
         EvnoRix
-        DCCB
         LORRATO
         CoopBankRalnonor1
         CyvelixMahilaSahakariCooperativeBank
@@ -925,7 +917,6 @@ Public Class EnumClass
         CKPBank
         ForeignBank
         ForCreditSupervisionBank
-        Rrbs
         Forcbb
         Isalami
         ForAgriculturalBank
@@ -933,7 +924,6 @@ Public Class EnumClass
         BankOf11
         CoOperativeBank
         CoopCS2
-        Gramin_Bank
         VELBEBEX
         CBS
         ILA
@@ -949,7 +939,6 @@ Public Class EnumClass
         VALRELIO
         FENSANOR
         ZENBEFEN
-        CoopBank
         BangladeshBank
         InvestorServicesTORRELIA
         GALTETRA
@@ -979,11 +968,9 @@ Public Class EnumClass
         BGB
         AAB
         JAKA
-        IOB
         D_B
         SFB
         OBTERO
-        bnTypeRRB
         IXVIVEX
         ELLELIA
         ZENRONIX
@@ -995,7 +982,6 @@ Public Class EnumClass
         IndividualBank
         Investment
         Bank_Union_Cooporative
-        Bank_Commercial
         BankGroup
         Bank_Union_Cooperative_Multiplic
         StateCooperative
@@ -1005,24 +991,18 @@ Public Class EnumClass
         CreditBank
         Imprest
         RegionalBank
-        Raldeza
         Lanremex
         JclCooperativeBank
         MCoreCoOperativeBank
         StandardChartered
-        gCoOpCentralBank
         gIndependentBank
-        gPrimaryAgriCoop
         gPrimaryCoOpBank
-        gUrbanCoOpBank
-        gStateCoOpBank
         Mutual
         Regular
         NoFRILending
         ARS
         DAR
         AgriCoopBank
-        U_C_B
         RisingTide
         Corporation
         Rural_Bank
@@ -1048,7 +1028,6 @@ Public Class EnumClass
         FinanceCorporation
         DenaBank
         IDBI
-        Islamic
         SGB
         Kerala
         J_K
@@ -1062,7 +1041,6 @@ Public Class EnumClass
         Pakistan
         NewZealand
         RenroRenNidhiLtd
-        Urban_Cooperative
         NonEliminatingBank
         MunicipalBodies
         Generic

@@ -425,7 +425,7 @@ Partial Public Class bAccounts
             ' power.
             If ForCorrection = True Then
 
-                If (rtnIntCalcType = BankNatureEnum.BankNatureJMCUB Or rtnIntCalcType = BankNatureEnum.BankNatureNBFC _
+                If (rtnIntCalcType = BankNatureEnum.BankNatureJMCUB Or rtnIntCalcType = BankNatureEnum.NBFC _
                     Or rtnIntCalcType = BankNatureEnum.BankNatureHFC Or value) And pOnDPower = False Then
 
                     DrawingPowerToCons = Math.Abs(AccountMaster.ClearBalance)
@@ -453,7 +453,7 @@ Partial Public Class bAccounts
                     ' For this group, instalments already paid are added to the new count. The
                     ' amount is spread only over the instalments not yet due, so pNumofInst must
                     ' exceed DueInstalment. For example, 120000 with 12 new and 0 due gives 10000.
-                    If rtnIntCalcType = BankNatureEnum.BankNatureJMCUB Or rtnIntCalcType = BankNatureEnum.BankNatureNBFC _
+                    If rtnIntCalcType = BankNatureEnum.BankNatureJMCUB Or rtnIntCalcType = BankNatureEnum.NBFC _
                         Or rtnIntCalcType = BankNatureEnum.BankNatureHFC Or value Then
                         'if paidinst # 0 the add it
                         .NumberOfInst = pNumofInst + .PaidInstalment
@@ -468,7 +468,7 @@ Partial Public Class bAccounts
                 If pInstAmt > 0 Then
                     .InstalmentAmount = pInstAmt
 
-                    If rtnIntCalcType = BankNatureEnum.BankNatureJMCUB Or rtnIntCalcType = BankNatureEnum.BankNatureNBFC _
+                    If rtnIntCalcType = BankNatureEnum.BankNatureJMCUB Or rtnIntCalcType = BankNatureEnum.NBFC _
                         Or rtnIntCalcType = BankNatureEnum.BankNatureHFC Or value Then
                         'if paidinst # 0 the add it
                         .NumberOfInst = Int(DrawingPowerToCons / .InstalmentAmount) + .PaidInstalment
@@ -656,7 +656,7 @@ Partial Public Class bAccounts
                         ' For the JMCUB, NBFC and HFC natures, or when BankShortName matches, an
                         ' instalment count derived from pInstAmt also counts the due instalments,
                         ' so the result is a schedule total.
-                        If pInstAmt > 0 And (rtnIntCalcType = BankNatureEnum.BankNatureJMCUB Or rtnIntCalcType = BankNatureEnum.BankNatureNBFC _
+                        If pInstAmt > 0 And (rtnIntCalcType = BankNatureEnum.BankNatureJMCUB Or rtnIntCalcType = BankNatureEnum.NBFC _
                             Or rtnIntCalcType = BankNatureEnum.BankNatureHFC Or value) Then
                             UpLimit_0_Changed_Principle = UpLimit_0_Changed_Principle + .DueInstalment
                             .NumberOfInst = UpLimit_0_Changed_Principle
@@ -685,7 +685,7 @@ Partial Public Class bAccounts
 
                     ' A missing amount, count or principal is an error only for the NBFC nature.
                     ' Other natures return True and leave the ByRef outputs untouched.
-                    If GetBankNature() = BankNatureEnum.BankNatureNBFC Then
+                    If GetBankNature() = BankNatureEnum.NBFC Then
                         ErrorStr = " Principle Amount Not Found. Correction Not Possible|"
                         isValidLoanRepSchd = False
                         Exit Function

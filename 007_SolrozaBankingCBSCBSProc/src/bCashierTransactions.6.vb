@@ -64,7 +64,7 @@ Partial Public Class bCashierTransactions
 
                 ' This check runs for cooperative banks only. It adds nothing to ErrorStr, so the
                 ' caller gets False with no reason text.
-                If GetBankNature = EnumClass.BankNatureEnum.eCooperativeBank Then
+                If GetBankNature = EnumClass.BankNatureEnum.CoOperativeBank Then
                     If IsValidForRejection(Me.TrnDate, Me.BranchCode, Me.Auto) = False Then
                         Reject = False
                         GoTo RejectNoConfirm
@@ -96,7 +96,7 @@ Partial Public Class bCashierTransactions
                 ElseIf dBankParameters.IsDualAuthoReqForSuspCust = EnumClass.YesNoEnum.Yes Then
                     ' The suspicious-customer check runs only when general dual authorisation is
                     ' off and the bank is cooperative.
-                    If GetBankNature = EnumClass.BankNatureEnum.eCooperativeBank Then
+                    If GetBankNature = EnumClass.BankNatureEnum.CoOperativeBank Then
                         Dim dSuspDetails As New dTrnSuspiciousDetails
 
                         Dim dtSuspDetails As DataTable = dSuspDetails.IsUnAuthoSuspiciousTrn(Me.TrnDate, Me.BranchCode, Me.DailyAuto)

@@ -173,7 +173,7 @@ Partial Public Class bChargeCalc : Inherits BusinessCommon
         Try
             ' Commercial banks take all arguments to GetServicetax. Everything below applies
             ' only to other bank natures.
-            If getBankNature() = BankNatureEnum.Commercial Then
+            If getBankNature() = BankNatureEnum.CommercialBank Then
                 mTotSTaxAmt = GetServicetax(mTaxCode, mTaxPatcode, pRetPLAcno, pWorkingDate, pInOutComm_Chg, pOutSTaxVoucherInfo, pServiceTaxApplicable, lockerTrn, mForReceivable, pSTaxAmt, pStaxInclude)
                 Return mTotSTaxAmt
             End If

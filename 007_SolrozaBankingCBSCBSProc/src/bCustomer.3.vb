@@ -76,7 +76,7 @@ Partial Public Class bCustomer : Inherits BusinessCommon : Implements IDisposabl
                         ' RRB and primary agricultural co-op banks take the overdue figures
                         ' from the report calculation. All other bank kinds work them out from
                         ' the loan details columns.
-                        If GetBankNature() = BankNatureEnum.RRB OrElse GetBankNature() = BankNatureEnum.PrimaryAgriculturalCoOpBank Then
+                        If GetBankNature() = BankNatureEnum.RegionalRuralBank OrElse GetBankNature() = BankNatureEnum.PrimaryAgriculturalCoOpBank Then
                             repObj = New ClsReport1
                             ' The report routine fills the due and recovered amounts, the
                             ' overdue interest and the overdue instalment count through its
@@ -139,7 +139,7 @@ Partial Public Class bCustomer : Inherits BusinessCommon : Implements IDisposabl
                             ' Commercial lines of credit use the full ledger: due principal,
                             ' charges, interest and penal, less what was recovered under each
                             ' head.
-                            If drpl("BaseType") = BaseTypeEnum.LineOfCredit AndAlso GetBankNature() = BankNatureEnum.Commercial Then
+                            If drpl("BaseType") = BaseTypeEnum.LineOfCredit AndAlso GetBankNature() = BankNatureEnum.CommercialBank Then
 
                                 drpl.Item("OverDueAmt") =
                                   (GetDecimalValue(loanDetails.Rows(0).Item("DuePrinciple")) + GetDecimalValue(loanDetails.Rows(0).Item("DueCharges")) + GetDecimalValue(loanDetails.Rows(0).Item("DueInterest")) + GetDecimalValue(loanDetails.Rows(0).Item("DuePenal"))) -
@@ -194,7 +194,7 @@ ExisTLoan:
                     End If
                     If loanDetails.Rows.Count > 0 Then
 
-                        If GetBankNature() = BankNatureEnum.RRB OrElse GetBankNature() = BankNatureEnum.PrimaryAgriculturalCoOpBank Then
+                        If GetBankNature() = BankNatureEnum.RegionalRuralBank OrElse GetBankNature() = BankNatureEnum.PrimaryAgriculturalCoOpBank Then
                             repObj = New ClsReport1
                             ' Same call as for own accounts, with the overdue instalment count
                             ' returned in JtInsDue.
@@ -234,7 +234,7 @@ ExisTLoan:
                             End If
 
 
-                            If drpl("BaseType") = BaseTypeEnum.LineOfCredit AndAlso GetBankNature() = BankNatureEnum.Commercial Then
+                            If drpl("BaseType") = BaseTypeEnum.LineOfCredit AndAlso GetBankNature() = BankNatureEnum.CommercialBank Then
 
                                 drpl.Item("OverDueAmt") =
                                     (GetDecimalValue(loanDetails.Rows(0).Item("DuePrinciple")) + GetDecimalValue(loanDetails.Rows(0).Item("DueCharges")) + GetDecimalValue(loanDetails.Rows(0).Item("DueInterest")) + GetDecimalValue(loanDetails.Rows(0).Item("DuePenal"))) -
@@ -285,7 +285,7 @@ ExisTLoan1:
                     End If
                     If loanDetails.Rows.Count > 0 Then
 
-                        If GetBankNature() = BankNatureEnum.RRB OrElse GetBankNature() = BankNatureEnum.PrimaryAgriculturalCoOpBank Then
+                        If GetBankNature() = BankNatureEnum.RegionalRuralBank OrElse GetBankNature() = BankNatureEnum.PrimaryAgriculturalCoOpBank Then
                             repObj = New ClsReport1
                             ' Same call as for own accounts, with the overdue instalment count
                             ' returned in SuretyInsDue.
@@ -324,7 +324,7 @@ ExisTLoan1:
                                 GoTo ExisTLoan2
                             End If
 
-                            If drpl("BaseType") = BaseTypeEnum.LineOfCredit AndAlso GetBankNature() = BankNatureEnum.Commercial Then
+                            If drpl("BaseType") = BaseTypeEnum.LineOfCredit AndAlso GetBankNature() = BankNatureEnum.CommercialBank Then
 
                                 drpl.Item("OverDueAmt") =
                                     (GetDecimalValue(loanDetails.Rows(0).Item("DuePrinciple")) + GetDecimalValue(loanDetails.Rows(0).Item("DueCharges")) + GetDecimalValue(loanDetails.Rows(0).Item("DueInterest")) + GetDecimalValue(loanDetails.Rows(0).Item("DuePenal"))) -

@@ -79,7 +79,7 @@ Partial Public Class bDailyTransactions
                                     If TrnProcessType <> TransProcessEnum.Deletion Then
                                         ' For RRBs a transfer debit on a used cheque is also
                                         ' blocking. A deletion never checks the used status.
-                                        If IsCalledFromPassing Or mvarCrDr = TransactionNatureEnum.ClearingDebit Or (mvarCrDr = TransactionNatureEnum.TransferDebit AndAlso GetBankNature() = BankNatureEnum.RRB) Then
+                                        If IsCalledFromPassing Or mvarCrDr = TransactionNatureEnum.ClearingDebit Or (mvarCrDr = TransactionNatureEnum.TransferDebit AndAlso GetBankNature() = BankNatureEnum.RegionalRuralBank) Then
                                             ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0119") & "|"
                                             ReturnValue = False
                                             Exit Try
@@ -113,7 +113,7 @@ Partial Public Class bDailyTransactions
                             ' Concatenating "" turns a Nothing cheque type into "", so Val gives
                             ' 0. Any cheque type other than 1 is refused for another branch's
                             ' account in urban co-op banks.
-                            If GetBankNature() = BankNatureEnum.UrbanCoopBank AndAlso Val(ChequeBook.ChequeType & "") <> 1 AndAlso myAccount.BranchCode <> BranchCode Then
+                            If GetBankNature() = BankNatureEnum.UrbanCooperativeBank AndAlso Val(ChequeBook.ChequeType & "") <> 1 AndAlso myAccount.BranchCode <> BranchCode Then
                                 ErrorStr &= "Inter branch transaction is not allowed for this cheque.|"
                                 ReturnValue = False
                                 Exit Try
@@ -288,7 +288,7 @@ Partial Public Class bDailyTransactions
                 ' For these bank natures, a GLAc3 head open to more than credit-only entry needs
                 ' the operator to hold credit access rights. Any exception from the rights lookup
                 ' is treated as a refusal.
-                If (_BankNature = BankNatureEnum.NABard OrElse _BankNature = BankNatureEnum.NABardFCI OrElse _BankNature = BankNatureEnum.Bharti OrElse _BankNature = BankNatureEnum.RRB OrElse _BankNature = BankNatureEnum.EBA) Then
+                If (_BankNature = BankNatureEnum.NABard OrElse _BankNature = BankNatureEnum.NABardFCI OrElse _BankNature = BankNatureEnum.Bharti OrElse _BankNature = BankNatureEnum.RegionalRuralBank OrElse _BankNature = BankNatureEnum.EBA) Then
                     If myAccount.GLPL.TrnAllow <> trnalw.Credit AndAlso myAccount.GLPL.TrnAllow <> trnalw.No Then
                         Dim dbAcAccessRights As New dAcAccessRights
                         Try

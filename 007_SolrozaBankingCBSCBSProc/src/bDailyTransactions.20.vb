@@ -82,7 +82,7 @@ Partial Public Class bDailyTransactions
             ' field within it. Example: for a list "R1^X^501|R2^Y^502" the account is 501. CDbl
             ' throws if that field is not numeric, and the Catch wraps it.
             If VoucherType = VoucherTypesEnum.CloseDeposit And RemainAmtPayMode = 3 Then
-                If _BankNature = BankNatureEnum.Regional Then
+                If _BankNature = BankNatureEnum.RegionalBank Then
                     dblCompoundAmount = RemainAmtAcNo
                 Else
                     RemitParam = New bRemitParameters
@@ -245,7 +245,7 @@ Partial Public Class bDailyTransactions
                 ' Other banks drop it always, except CoopSanchayanPatra when deposit plus interest
                 ' is below maturity and the maturity date equals the provision date.
                 If TmpTranType = VoucherTypesEnum.CloseDeposit Then
-                    If _BankNature = BankNatureEnum.Commercial Then
+                    If _BankNature = BankNatureEnum.CommercialBank Then
                         'Computed interest is not updated when the closing date is on or before the maturity date
                         If CDate(mvarTrnDate) <= CDate(.MaturityDate) Then
                             mvarTaxAmount = TaxAmount
@@ -1287,7 +1287,7 @@ Post_DebitToAccount:
                     ' amount. Example: 10000 + 800 + 200 = 11000 gives interest 1000. In each case
                     ' paid becomes interest less cumulative tax.
                     If .IsMatured Then
-                        If _BankNature = BankNatureEnum.Regional Then
+                        If _BankNature = BankNatureEnum.RegionalBank Then
                             If TmpTranType = VoucherTypesEnum.CloseDeposit Then
                                 If .InterestAmount = 0 Then
                                     .InterestAmount = .InterestAmount + mvarInterestDebitToAccount
@@ -1442,7 +1442,7 @@ Post_DebitToAccount:
 
                                     mvarTrnType = 1 'Debit Renewal
                                     mvarTokenID = mRenewToken
-                                    If _BankNature = BankNatureEnum.Cooperative Then
+                                    If _BankNature = BankNatureEnum.CoOperativeBank Then
                                         If CashierAuto > 0 Then DenominationFlag = 1
                                     End If
                                 Else
@@ -1731,7 +1731,7 @@ Post_DebitToAccount:
                         ' 0.001. Cooperative pre-closures after maturity stay open.
                         If Math.Abs((.DepositAmount - .PartWithdrawal) - (mvarAmountDebitCredit + mvarOldWorkingBalance + CashPayAmt)) <= 0.001 Or _
                                 Math.Abs((.DepositAmount - .PartWithdrawal) - (mvarAmountDebitCredit - (mvarInterestDebitToAccount - mAvailBal))) <= 0.001 Then
-                            If Not (TmpTranType = VoucherTypesEnum.CashPreClosureAfterMaturity And _BankNature = BankNatureEnum.Cooperative) Then
+                            If Not (TmpTranType = VoucherTypesEnum.CashPreClosureAfterMaturity And _BankNature = BankNatureEnum.CoOperativeBank) Then
                                 .Status = 9
                                 .ClosingAmount = mTotalAmount
                                 .ClosingDate = mvarTrnDate

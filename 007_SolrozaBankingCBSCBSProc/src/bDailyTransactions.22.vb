@@ -131,7 +131,7 @@ Partial Public Class bDailyTransactions
                 Else
                     ' For DCCB borrower-type accounts the balance sign is negated before freezing
                     ' and the amount are taken off.
-                    If _BankNature = BankNatureEnum.DCCB Then
+                    If _BankNature = BankNatureEnum.DistrictCentralCooperativeBank Then
                         If myAccount.AccountType.IsBorrowerType = 1 Then
                             AvailableAmt = (-.ClearBalance) - .FreezingAmount - TrnAmount
                         Else

@@ -70,7 +70,7 @@ Partial Public Class bDailyTransactions
             mcBranchHOAccounts = New dBranchHOAccounts
 
             ''''''''''''''''''''''''''''''''Based on transaction taken A/c' HO branch account number and for ac of HO branch
-            If _BankNature = BankNatureEnum.Specialised OrElse _BankNature = BankNatureEnum.Cooperative Then
+            If _BankNature = BankNatureEnum.Specialised OrElse _BankNature = BankNatureEnum.CoOperativeBank Then
                 ' Only Specialised and Cooperative banks check whether the account itself is an
                 ' HO-branch account. For other natures the head-office path is taken only when the
                 ' transaction branch is head office.
@@ -119,7 +119,7 @@ Partial Public Class bDailyTransactions
 
                         ' Cooperative demand-loan cash modules post as PayAgainstLoan, and all
                         ' other contras post as Receivable.
-                        If _BankNature = BankNatureEnum.Cooperative And (pOrgVchTakenFrom = ModuleTypesEnum.CashPay_DemandLoan OrElse pOrgVchTakenFrom = ModuleTypesEnum.CashReceipt_DemandLoan) Then
+                        If _BankNature = BankNatureEnum.CoOperativeBank And (pOrgVchTakenFrom = ModuleTypesEnum.CashPay_DemandLoan OrElse pOrgVchTakenFrom = ModuleTypesEnum.CashReceipt_DemandLoan) Then
                             'Payment against demand loan
                             mvarTrnType = TransactionTypeEnum.PayAgainstLoan
                         Else
@@ -212,7 +212,7 @@ Partial Public Class bDailyTransactions
                                 mvarTrnType = TransactionTypeEnum.Transfer
                             End If
 
-                            If _BankNature = BankNatureEnum.Cooperative And (pOrgVchTakenFrom = ModuleTypesEnum.CashPay_DemandLoan OrElse pOrgVchTakenFrom = ModuleTypesEnum.CashReceipt_DemandLoan) Then
+                            If _BankNature = BankNatureEnum.CoOperativeBank And (pOrgVchTakenFrom = ModuleTypesEnum.CashPay_DemandLoan OrElse pOrgVchTakenFrom = ModuleTypesEnum.CashReceipt_DemandLoan) Then
                                 'Payment against demand loan
                                 mvarTrnType = TransactionTypeEnum.PayAgainstLoan
                             End If
@@ -273,7 +273,7 @@ Partial Public Class bDailyTransactions
                         mvarBranchCode = pAcHostBr
                         ' For these three bank natures, a transaction taken at that returned
                         ' branch posts the contra to the account branch's HO account instead.
-                        If _BankNature = BankNatureEnum.Cooperative OrElse _BankNature = BankNatureEnum.PrimaryUrbanInstitution OrElse _BankNature = BankNatureEnum.PrimaryAgric_Dev_Bank Then
+                        If _BankNature = BankNatureEnum.CoOperativeBank OrElse _BankNature = BankNatureEnum.PrimaryUrbanInstitution OrElse _BankNature = BankNatureEnum.PrimaryAgric_Dev_Bank Then
                             If blnIsHOBranch Then
                                 mvarAcNo = lngAcBranchHOAcNo
                             Else
@@ -285,7 +285,7 @@ Partial Public Class bDailyTransactions
                         mvarAmount = pAmount
                         ''taking imprest
                         mvarTrnType = TransactionTypeEnum.Transfer
-                        If _BankNature = BankNatureEnum.Cooperative And (pOrgVchTakenFrom = ModuleTypesEnum.CashPay_DemandLoan OrElse pOrgVchTakenFrom = ModuleTypesEnum.CashReceipt_DemandLoan) Then
+                        If _BankNature = BankNatureEnum.CoOperativeBank And (pOrgVchTakenFrom = ModuleTypesEnum.CashPay_DemandLoan OrElse pOrgVchTakenFrom = ModuleTypesEnum.CashReceipt_DemandLoan) Then
                             'Payment against demand loan
                             mvarTrnType = TransactionTypeEnum.PayAgainstLoan
                         Else
@@ -380,7 +380,7 @@ Partial Public Class bDailyTransactions
                                 mvarTrnType = TransactionTypeEnum.Transfer
                             End If
 
-                            If _BankNature = BankNatureEnum.Cooperative And (pOrgVchTakenFrom = ModuleTypesEnum.CashPay_DemandLoan OrElse pOrgVchTakenFrom = ModuleTypesEnum.CashReceipt_DemandLoan) Then
+                            If _BankNature = BankNatureEnum.CoOperativeBank And (pOrgVchTakenFrom = ModuleTypesEnum.CashPay_DemandLoan OrElse pOrgVchTakenFrom = ModuleTypesEnum.CashReceipt_DemandLoan) Then
                                 'Payment against demand loan
                                 mvarTrnType = TransactionTypeEnum.PayAgainstLoan
                             End If
@@ -515,7 +515,7 @@ Partial Public Class bDailyTransactions
                                     mvarBranchCode = intAcBranchCode
                                     mvarAcNo = lngAcHOAcNo
                                     mvarTrnType = TransactionTypeEnum.Transfer
-                                    If _BankNature = BankNatureEnum.Cooperative And (pOrgVchTakenFrom = ModuleTypesEnum.CashPay_DemandLoan OrElse pOrgVchTakenFrom = ModuleTypesEnum.CashReceipt_DemandLoan) Then
+                                    If _BankNature = BankNatureEnum.CoOperativeBank And (pOrgVchTakenFrom = ModuleTypesEnum.CashPay_DemandLoan OrElse pOrgVchTakenFrom = ModuleTypesEnum.CashReceipt_DemandLoan) Then
                                         'Payment against demand loan
                                         mvarTrnType = TransactionTypeEnum.PayAgainstLoan
                                     Else
@@ -547,7 +547,7 @@ Partial Public Class bDailyTransactions
                                         mvarAcNo = lngAcBranchHOAcNo
                                         mvarBranchCode = intAcBranchCode
                                         mvarTrnType = TransactionTypeEnum.Transfer
-                                        If _BankNature = BankNatureEnum.Cooperative And (pOrgVchTakenFrom = ModuleTypesEnum.CashPay_DemandLoan OrElse pOrgVchTakenFrom = ModuleTypesEnum.CashReceipt_DemandLoan) Then
+                                        If _BankNature = BankNatureEnum.CoOperativeBank And (pOrgVchTakenFrom = ModuleTypesEnum.CashPay_DemandLoan OrElse pOrgVchTakenFrom = ModuleTypesEnum.CashReceipt_DemandLoan) Then
                                             'Payment against demand loan
                                             mvarTrnType = TransactionTypeEnum.PayAgainstLoan
                                         Else

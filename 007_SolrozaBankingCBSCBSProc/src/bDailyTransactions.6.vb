@@ -170,7 +170,7 @@ Partial Public Class bDailyTransactions
                 End Select
             End If
 
-            If _BankNature = EnumClass.BankNatureEnum.Rrbs Then
+            If _BankNature = EnumClass.BankNatureEnum.RegionalRuralBank Then
                 ' Any nonzero TrnAllow enables the check. A value of 2 limits credits and a
                 ' value of 1 limits debits, and only against the branch's own GL/PL record.
                 If myAccount.BaseType = EnumClass.SchemeBaseTypeEnum.GlAdvancePL AndAlso myAccount.GLPL.TrnAllow Then
@@ -817,7 +817,7 @@ Partial Public Class bDailyTransactions
                 ' Appending "" turns a missing BankShortName setting into an empty string, so
                 ' ToUpper does not fail. This bank group also checks the balance on credits to
                 ' overdraft accounts.
-                If _BankNature = EnumClass.BankNatureEnum.Rrbs OrElse _BankNature = EnumClass.BankNatureEnum.ForAgriculturalBank OrElse (ConfigurationManager.AppSettings("BankShortName") & "").ToUpper = "MIDETIA" Then
+                If _BankNature = EnumClass.BankNatureEnum.RegionalRuralBank OrElse _BankNature = EnumClass.BankNatureEnum.ForAgriculturalBank OrElse (ConfigurationManager.AppSettings("BankShortName") & "").ToUpper = "MIDETIA" Then
                     If mvarCrDr <= TransactionNatureEnum.CreditTransferReveral Then
                         If (myAccount.BaseType = SchemeBaseTypeEnum.Overdraft) Then
                             If Not IsValidForBalanceShort() Then blnValidAc = False

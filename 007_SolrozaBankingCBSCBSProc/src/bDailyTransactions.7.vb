@@ -212,7 +212,7 @@ Partial Public Class bDailyTransactions
                             'RD deposit
                             Dim mul As Decimal
 
-                            If _BankNature = BankNatureEnum.Gramin_Bank Then
+                            If _BankNature = BankNatureEnum.GraminBank Then
 
                                 ' For Gramin banks, an installment dated on the deposit date is
                                 ' refused when the voucher comes from the Recurring module.

@@ -93,7 +93,7 @@ Public Class bDayBegin
             RaiseEvent Process(GetBusinessMessage(BusinessResource.CommonResource, "Msg1409"))
             bOK = objDB.UpdateLastOperationDate(PreviousDate)
 
-            If GetBankNature() = BankNatureEnum.Cooperative Then
+            If GetBankNature() = BankNatureEnum.CoOperativeBank Then
                 RaiseEvent Process(GetBusinessMessage(BusinessResource.CommonResource2, "Msg0331"))
                 bOK = objDB.UpdateDrInterestIndAfterDrIntApplyPeriod(p_CurrentDate)
                 For intCnt = 1 To 5

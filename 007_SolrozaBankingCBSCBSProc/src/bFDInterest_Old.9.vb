@@ -174,7 +174,7 @@ Partial Public Class bFDInterest_Old
                 stdt = New Date(stdt.Year, stdt.Month, nMinDaysToAllowInterest)
             End If
             ' Only co-operative banks cap the monthly balance at the installment dues.
-            If GetBankNature() = BankNatureEnum.CoOpBank Then
+            If GetBankNature() = BankNatureEnum.CoOperativeBank Then
                 '----------------------------------------------------------
                 'Fixed for Interest calculation for RD account on 06-Jun-2003 
                 'Interest will be calculated on Monthly basis after 30 days
@@ -235,7 +235,7 @@ Partial Public Class bFDInterest_Old
                 End If
 
                 '-----------------------------------------------------------------------------
-                If GetBankNature() = BankNatureEnum.CoOpBank Then
+                If GetBankNature() = BankNatureEnum.CoOperativeBank Then
                     ' Dues of zero mean no cap. Otherwise the balance earning interest never
                     ' exceeds the installments due, so amounts paid ahead earn nothing.
                     If varInstallmentDues <> 0 And varInstallmentDues < varOSAmount Then

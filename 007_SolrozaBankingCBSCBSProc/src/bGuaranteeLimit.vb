@@ -467,7 +467,7 @@ Public Class bGuaranteeLimit : Inherits BusinessCommon : Implements IDisposable
                 GoTo ExitFn
             End If
             ' Cooperative banks skip the free-security check and go straight to success.
-            If GetBankNature = BankNatureEnum.Cooperative Then GoTo label
+            If GetBankNature = BankNatureEnum.CoOperativeBank Then GoTo label
 
             ' FetchWorkingDate's result is turned into a Date by CDate inside GetSecurityLineAmt.
             ' A value that cannot convert throws, and the error is wrapped by LANVOVEXError.

@@ -66,7 +66,7 @@ Partial Public Class bIntApply
                     ' Cooperative banks with BaseType 4, the turnover check on and npacode up to 4
                     ' have debit plus penal interest capped at the drawing power from GetTotalDP.
                     ' The amount over the cap goes to Old7Int.
-                    If (enmBankNature = EnumClass.BankNatureEnum.cooperative) And (drAcMst("BaseType") = 4) And (mIsTurnOverCheck = True) And Val(drAcMst("npacode").ToString) <= 4 Then
+                    If (enmBankNature = EnumClass.BankNatureEnum.CoOperativeBank) And (drAcMst("BaseType") = 4) And (mIsTurnOverCheck = True) And Val(drAcMst("npacode").ToString) <= 4 Then
                         curMaxIndInt = 0 : curActInt = 0 : mPendingIntforInd7 = 0 : curOverLimitInt = 0
                         curMaxIndInt = GetTotalDP(drAcMst("AcNo"), curOverLimitInt)
                         curActInt = IIf(IsDBNull(drAcMst("DrInterest")), 0, drAcMst("DrInterest"))
@@ -156,7 +156,7 @@ Partial Public Class bIntApply
                         ' qualify only when one of the capping branches above matched this row and
                         ' left nonzero interest. A penal-only posting also needs mIncludePenal 1
                         ' and mvarIsForEMIPenal set.
-                        If ((((mintInterestIndDr = 0) Or (Val(drAcType("prematurecompounded") & "") = 1 And mintInterestIndDr = 2 And Not curActInt = 0 And Val(drAcMst("npacode").ToString) < 2)) Or ((mintInterestIndDr = 2 And Not curActInt = 0) And (GetBankNature = EnumClass.BankNatureEnum.cooperative) And (drAcMst("BaseType") = 4) And (mIsTurnOverCheck = True) And Val(drAcMst("npacode").ToString) <= 4)) And ((curApplyInt > 0) Or ((mIncludePenal = 1) And (curApplyPenalInt > 0) And (curApplyInt <= 0) And (mvarIsForEMIPenal = True)))) Then
+                        If ((((mintInterestIndDr = 0) Or (Val(drAcType("prematurecompounded") & "") = 1 And mintInterestIndDr = 2 And Not curActInt = 0 And Val(drAcMst("npacode").ToString) < 2)) Or ((mintInterestIndDr = 2 And Not curActInt = 0) And (GetBankNature = EnumClass.BankNatureEnum.CoOperativeBank) And (drAcMst("BaseType") = 4) And (mIsTurnOverCheck = True) And Val(drAcMst("npacode").ToString) <= 4)) And ((curApplyInt > 0) Or ((mIncludePenal = 1) And (curApplyPenalInt > 0) And (curApplyInt <= 0) And (mvarIsForEMIPenal = True)))) Then
 
                             ' Penal interest is added to the posting only when penal is requested
                             ' and the account's penal indicator is 0.
@@ -204,7 +204,7 @@ Partial Public Class bIntApply
                             End If
                             ' Only cooperative banks record the applied amount back on the account
                             ' row.
-                            If enmBankNature = EnumClass.BankNatureEnum.cooperative Then
+                            If enmBankNature = EnumClass.BankNatureEnum.CoOperativeBank Then
                                 drAcMst("DrAppliedAmt") = vnDTAmount
                             End If
                             decTodAmount = decTodAmount + vnDTAmount

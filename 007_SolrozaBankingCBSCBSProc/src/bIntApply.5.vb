@@ -88,7 +88,7 @@ Partial Public Class bIntApply
                 ' For these accounts DrInterest is swapped for Old7Int for this pass, and the
                 ' accrued figure is kept in ileftprematureint. The block after the postings puts
                 ' it back, so both blocks must test the same condition.
-                If (mBankNature = EnumClass.BankNatureEnum.Cooperative And drAcMst("Basetype") = 4 And darac) Or
+                If (mBankNature = EnumClass.BankNatureEnum.CoOperativeBank And drAcMst("Basetype") = 4 And darac) Or
                   (Val(drAcType("prematurecompounded") & "") = 1 And Val(drAcMst("npacode").ToString) < 2) Then
                     ileftprematureint = Val(drAcMst("DrInterest") & "")
                     mPendingIntforInd7 = Val(drAcMst("Old7Int") & "")
@@ -103,9 +103,9 @@ Partial Public Class bIntApply
                 mGstAccount = IIf(IsDBNull(drAcMst("PenalonNPA")), 0, drAcMst("PenalOnNPA"))
                 ' The field mPendingIntforInd7 is set only inside the swap block above and is not
                 ' cleared for each account.
-                If (mPenalStatus = 2 Or ((mPendingIntforInd7 <> 0 And (mBankNature = EnumClass.BankNatureEnum.Cooperative And drAcMst("Basetype") = 4 And darac)) Or
+                If (mPenalStatus = 2 Or ((mPendingIntforInd7 <> 0 And (mBankNature = EnumClass.BankNatureEnum.CoOperativeBank And drAcMst("Basetype") = 4 And darac)) Or
                     (Val(drAcType("prematurecompounded") & "") = 1))) And (mDrInt > 0 Or mPnlInt > 0) Then
-                    If mBankNature = EnumClass.BankNatureEnum.Cooperative Then
+                    If mBankNature = EnumClass.BankNatureEnum.CoOperativeBank Then
                         ' npTurnOver is declared outside the loop and is only set here. Other bank
                         ' natures keep whatever value it already holds.
                         npTurnOver = Val(drAcMst("CrTurnOver").ToString) - Val(drAcMst("DrTurnOver").ToString)
@@ -130,7 +130,7 @@ Partial Public Class bIntApply
                         vnDTAmount = vnDrapprecamt
                         mRoundOff = IIf(IsDBNull(dr.Item("DebitInterestRoundOff")), 0, dr.Item("DebitInterestRoundOff"))
                         vnDTAmount = RoundOff(vnDTAmount, mRoundOff)
-                        If mBankNature = EnumClass.BankNatureEnum.Cooperative Then
+                        If mBankNature = EnumClass.BankNatureEnum.CoOperativeBank Then
                             drAcMst("DrAppliedAmt") = vnDTAmount
                         End If
                         vnDTCrDr = EnumClass.CrDrEnum.Debit
@@ -160,7 +160,7 @@ Partial Public Class bIntApply
 
                         ' Cooperative banks get no credit leg here. Their recovered amount is kept
                         ' in DrAppliedAmt on the account row.
-                        If mBankNature <> EnumClass.BankNatureEnum.Cooperative Then
+                        If mBankNature <> EnumClass.BankNatureEnum.CoOperativeBank Then
 
                             sSaveDailyTrn()
 
@@ -178,13 +178,13 @@ skippingmsg:
                         vnDTAmount = RoundOff(vnDTAmount, mRoundOff)
                         ' On a cooperative bank, NPA codes above 1 go to the NPA total. This keeps
                         ' bad-loan interest out of the normal Ind7 total.
-                        If Val(drAcMst("NPACode") & "") > 1 And mBankNature = EnumClass.BankNatureEnum.CoopBank Then
+                        If Val(drAcMst("NPACode") & "") > 1 And mBankNature = EnumClass.BankNatureEnum.CoOperativeBank Then
                             vnBrInd7NPA += vnDTAmount
                             vsDTParticular = "NPA Interest"
                         Else
                             vnBrInd7 += vnDTAmount
                             vsDTParticular = "Ind7 Interest"
-                            If mBankNature = EnumClass.BankNatureEnum.CoopBank Then vsDTParticular = "OD Interest"
+                            If mBankNature = EnumClass.BankNatureEnum.CoOperativeBank Then vsDTParticular = "OD Interest"
                         End If
                         vnDTCrDr = EnumClass.CrDrEnum.Debit
                         vnDTAcNo = drAcMst("AcNo")
@@ -212,13 +212,13 @@ skippingmsg:
                             vnDTAmount = IIf(IsDBNull(drAcMst("DrInterest")), 0, drAcMst("DrInterest"))
                             mRoundOff = IIf(IsDBNull(dr.Item("DebitInterestRoundOff")), 0, dr.Item("DebitInterestRoundOff"))
                             vnDTAmount = RoundOff(vnDTAmount, mRoundOff)
-                            If Val(drAcMst("NPACode") & "") > 1 And mBankNature = EnumClass.BankNatureEnum.CoopBank Then
+                            If Val(drAcMst("NPACode") & "") > 1 And mBankNature = EnumClass.BankNatureEnum.CoOperativeBank Then
                                 vnBrInd7NPA += vnDTAmount
                                 vsDTParticular = "NPA Interest"
                             Else
                                 vnBrInd7 += vnDTAmount
                                 vsDTParticular = "Ind7 Interest"
-                                If mBankNature = EnumClass.BankNatureEnum.CoopBank Then vsDTParticular = "OD Interest"
+                                If mBankNature = EnumClass.BankNatureEnum.CoOperativeBank Then vsDTParticular = "OD Interest"
                             End If
                             vnDTCrDr = EnumClass.CrDrEnum.Debit
                             vnDTAcNo = drAcMst("AcNo")
@@ -252,7 +252,7 @@ skippingmsg:
                                 ' mRoundOff is reused as last loaded from DebitInterestRoundOff,
                                 ' not read again for the penal amount.
                                 vnDTAmount = RoundOff(vnDrapprecamt, mRoundOff)
-                                If mBankNature = EnumClass.BankNatureEnum.Cooperative Then
+                                If mBankNature = EnumClass.BankNatureEnum.CoOperativeBank Then
                                     drAcMst("PnlAppliedAmt") = vnDTAmount
                                 End If
                                 vsDTParticular = "Penal Interest Voucher"
@@ -276,7 +276,7 @@ skippingmsg:
                                     GoTo skippingmsgagain
                                 End If
 
-                                If mBankNature <> EnumClass.BankNatureEnum.Cooperative Then
+                                If mBankNature <> EnumClass.BankNatureEnum.CoOperativeBank Then
 
                                     sSaveDailyTrn()
                                 End If
@@ -288,7 +288,7 @@ skippingmsgagain:           vnDTAmount = IIf(IsDBNull(drAcMst("PenalInterest")),
                             vnBrInd7Penal += vnDTAmount
                             vnDTCrDr = EnumClass.CrDrEnum.Debit
                             vsDTParticular = "Penal Ind7 Interest"
-                            If mBankNature = EnumClass.BankNatureEnum.CoopBank Then vsDTParticular = "Extra Interest"
+                            If mBankNature = EnumClass.BankNatureEnum.CoOperativeBank Then vsDTParticular = "Extra Interest"
                             vnDTAcNo = drAcMst("AcNo")
                             vnDTTrnType = EnumClass.AccountTrnTypeEnum.Interest
                             vnDTBrCode = drAcMst("BranchCode")
@@ -310,7 +310,7 @@ skippingmsgagain:           vnDTAmount = IIf(IsDBNull(drAcMst("PenalInterest")),
 
                 ' This puts back the DrInterest swapped out above, so the row ends the pass
                 ' holding its accrued figure rather than Old7Int.
-                If (mBankNature = EnumClass.BankNatureEnum.Cooperative And drAcMst("Basetype") = 4 And darac) Or
+                If (mBankNature = EnumClass.BankNatureEnum.CoOperativeBank And drAcMst("Basetype") = 4 And darac) Or
                   (Val(drAcType("prematurecompounded") & "") = 1 And Val(drAcMst("npacode").ToString) < 2) Then
 
 

@@ -224,7 +224,7 @@ Exit_Part:
             If objACNew.GetRecord(pAcNo, Nothing, 0, 0.0F, True, True) Then
                 DispAcAlpha = objACNew.AccountType.AlphaCode
                 DispAcCurrency = objACNew.CurrencyCode
-                If Not ((objACNew.BaseType = 2 And getBankNature = Enums.EnumClass.BankNatureEnum.Commercial) Or objACNew.BaseType = 3 Or objACNew.BaseType = 4 Or objACNew.BaseType = 5) Then
+                If Not ((objACNew.BaseType = 2 And getBankNature = Enums.EnumClass.BankNatureEnum.CommercialBank) Or objACNew.BaseType = 3 Or objACNew.BaseType = 4 Or objACNew.BaseType = 5) Then
                     IsValidAccount = False
                     ErrorStr += GetBusinessMessage(BusinessResource.CommonResource, "Msg0992") & "|"
                 Else

@@ -1944,7 +1944,7 @@ Public Class bLoanDetails
             End If
 
             'Store cleared instalments as recovered instalments
-            If intBankNature = BankNatureEnum.AAB Or intBankNature = BankNatureEnum.JAKA Or intBankNature = BankNatureEnum.IOB Or blnIsFiveInstCalculation Then
+            If intBankNature = BankNatureEnum.AAB Or intBankNature = BankNatureEnum.JAKA Or intBankNature = BankNatureEnum.IndianOverseas Or blnIsFiveInstCalculation Then
                 ' For these bank natures recoveries are not converted to instalments. Equated
                 ' loans count none as paid, and other types take PaidInstalment.
                 If InstallmentType = 0 Then
@@ -1961,7 +1961,7 @@ Public Class bLoanDetails
             ' 200000 with pDuePrin 30000 gives 170000. With pOnDPower set, the drawing-power
             ' branch is taken for every bank nature.
             If mvarApparentLoanAmount <= 0 OrElse ForCorrection Then
-                If (intBankNature = BankNatureEnum.AAB Or intBankNature = BankNatureEnum.JAKA Or intBankNature = BankNatureEnum.IOB Or blnIsFiveInstCalculation) And Not pOnDPower Then
+                If (intBankNature = BankNatureEnum.AAB Or intBankNature = BankNatureEnum.JAKA Or intBankNature = BankNatureEnum.IndianOverseas Or blnIsFiveInstCalculation) And Not pOnDPower Then
                     mvarApparentLoanAmount = Math.Abs(mvarLoanAcc.AccountMaster.ClearBalance)
                 Else
                     If pOnDPower Then
@@ -1975,7 +1975,7 @@ Public Class bLoanDetails
                 ' This runs before GetList, so the rows read back below are only those that
                 ' DeleteExistingSchd(pAcno, pFromInstNo) left in place.
                 .DeleteExistingSchd(pAcno, pFromInstNo)
-                If (intBankNature = BankNatureEnum.AAB Or intBankNature = BankNatureEnum.JAKA Or intBankNature = BankNatureEnum.IOB Or blnIsFiveInstCalculation) And pFromInstNo > 1 Then
+                If (intBankNature = BankNatureEnum.AAB Or intBankNature = BankNatureEnum.JAKA Or intBankNature = BankNatureEnum.IndianOverseas Or blnIsFiveInstCalculation) And pFromInstNo > 1 Then
                     rsRepayTemp = mvarLoanRepaySch.GetList(pAcno)
                     If rsRepayTemp.Rows.Count > 0 Then
                         ' Sum of principal already scheduled in the kept rows. Val of an empty
@@ -2025,7 +2025,7 @@ Public Class bLoanDetails
                 ' at 0, or at the kept principal for IOB when rows were kept.
                 If InstallmentType = 0 Then
                     mtmpRemainingPrinciple = 0
-                    If intBankNature = BankNatureEnum.IOB And mdcExistingPrinciple <> 0 Then
+                    If intBankNature = BankNatureEnum.IndianOverseas And mdcExistingPrinciple <> 0 Then
                         mtmpRemainingPrinciple = mdcExistingPrinciple
                     End If
                 End If
@@ -2063,7 +2063,7 @@ Public Class bLoanDetails
                         End If
                         .InstalmentDate = RegionCalendar.GetEnglishDate(strBrokenDate)
                     Else
-                        If intBankNature = BankNatureEnum.AAB Or intBankNature = BankNatureEnum.JAKA Or intBankNature = BankNatureEnum.IOB Or blnIsFiveInstCalculation Then
+                        If intBankNature = BankNatureEnum.AAB Or intBankNature = BankNatureEnum.JAKA Or intBankNature = BankNatureEnum.IndianOverseas Or blnIsFiveInstCalculation Then
                             ' Offsets count from the start date, so instalment pFromInstNo lands
                             ' one period after it when DueInstalment equals PaidInstalment. Each
                             ' unpaid due instalment pushes the dates one period further, less one
@@ -2192,7 +2192,7 @@ Public Class bLoanDetails
                                 ' natures only NumberOfInst - (pFromInstNo - 1) instalments are
                                 ' counted against the base.
                                 If .BalancePrincipal < 0 Then
-                                    If intBankNature = BankNatureEnum.AAB Or intBankNature = BankNatureEnum.JAKA Or intBankNature = BankNatureEnum.IOB Or blnIsFiveInstCalculation Then
+                                    If intBankNature = BankNatureEnum.AAB Or intBankNature = BankNatureEnum.JAKA Or intBankNature = BankNatureEnum.IndianOverseas Or blnIsFiveInstCalculation Then
                                         .Amount = .Amount - Math.Abs(mvarApparentLoanAmount - (InstalmentAmount * (NumberOfInst - (pFromInstNo - 1))))
                                     Else
                                         .Amount = .Amount - Math.Abs(mvarApparentLoanAmount - (InstalmentAmount * NumberOfInst))
@@ -2235,8 +2235,8 @@ Public Class bLoanDetails
                             ' to even, and shifts both the period and the term by DueInstalment.
                             ' Financial.PPmt throws ArgumentException when the period falls
                             ' outside 1 to the term, so lngI must exceed DueInstalment.
-                            If (intBankNature = BankNatureEnum.AAB Or intBankNature = BankNatureEnum.IOB Or blnIsFiveInstCalculation) And InstallmentType = 0 Then
-                                If intBankNature = BankNatureEnum.IOB Then
+                            If (intBankNature = BankNatureEnum.AAB Or intBankNature = BankNatureEnum.IndianOverseas Or blnIsFiveInstCalculation) And InstallmentType = 0 Then
+                                If intBankNature = BankNatureEnum.IndianOverseas Then
                                     InstPrinciple = Math.Round(PPmt(CDbl(LoanRecInterest / 1200), CDbl(lngI - DueInstalment), CDbl(NumberOfInst - DueInstalment), CDbl(-(mvarApparentLoanAmount)), 0, DueDate.EndOfPeriod))
                                 End If
                             Else
@@ -2299,7 +2299,7 @@ Public Class bLoanDetails
                 ' the first one due on or after the posting date. It is read from the first
                 ' mvarPrevSerialNo rows of GetList, so the list must hold at least that many rows
                 ' in instalment order.
-                If Not (intBankNature = BankNatureEnum.AAB) And Not (intBankNature = BankNatureEnum.JAKA) And Not (intBankNature = BankNatureEnum.IOB) And Not blnIsFiveInstCalculation Then
+                If Not (intBankNature = BankNatureEnum.AAB) And Not (intBankNature = BankNatureEnum.JAKA) And Not (intBankNature = BankNatureEnum.IndianOverseas) And Not blnIsFiveInstCalculation Then
                     rsRepayTemp = mvarLoanRepaySch.GetList(pAcno)
                     For intJ = 0 To mvarPrevSerialNo - 1
                         GrossReceipt = GrossReceipt + Val(rsRepayTemp.Rows(intJ).Item("PrincipleBreakUp").ToString)
@@ -2337,7 +2337,7 @@ Public Class bLoanDetails
                         mvarApparentLoanAmount = Principle
 
                     End If
-                    If intBankNature = BankNatureEnum.IOB Or blnIsFiveInstCalculation Then
+                    If intBankNature = BankNatureEnum.IndianOverseas Or blnIsFiveInstCalculation Then
                         mvarApparentLoanAmount = Principle
 
                         lngLastReceiptInstNo = PaidInstalment
@@ -2349,8 +2349,8 @@ Public Class bLoanDetails
                     End If
                     ' With pOnDPower these bank natures pass 0 in place of the loan amount, and
                     ' IOB also passes 0 in place of the kept principal.
-                    If (intBankNature = BankNatureEnum.AAB Or intBankNature = BankNatureEnum.JAKA Or intBankNature = BankNatureEnum.IOB Or blnIsFiveInstCalculation) And pOnDPower Then
-                        If intBankNature = BankNatureEnum.IOB Then
+                    If (intBankNature = BankNatureEnum.AAB Or intBankNature = BankNatureEnum.JAKA Or intBankNature = BankNatureEnum.IndianOverseas Or blnIsFiveInstCalculation) And pOnDPower Then
+                        If intBankNature = BankNatureEnum.IndianOverseas Then
                             GenerateNewSchd = .UpdateLoanInfo(pAcno, InstalmentAmount, CLng(NumberOfInst + intI), lngLastReceiptInstNo, mvarPrevSerialNo, CummulativeDueDate, 0, 0, GrossReceipt, CDate(mvarInstlDate))
                         Else
                             GenerateNewSchd = .UpdateLoanInfo(pAcno, InstalmentAmount, CLng(NumberOfInst + intI), lngLastReceiptInstNo, mvarPrevSerialNo, CummulativeDueDate, 0, mdcExistingPrinciple, GrossReceipt, CDate(mvarInstlDate))

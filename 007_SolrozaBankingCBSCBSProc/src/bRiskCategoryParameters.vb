@@ -433,7 +433,7 @@ Public Class bRiskCategoryParameters
 
                             ' Commercial banks use the stored amounts as absolute thresholds for
                             ' every base type.
-                            If bytBankNature = BankNatureEnum.Commercial Then
+                            If bytBankNature = BankNatureEnum.CommercialBank Then
                                 DrHRiskAmt = bizRiskCategoryParameters.DrHighRiskAmount
                                 DrMRiskAmt = bizRiskCategoryParameters.DrMediumRiskAmount
                                 DrLRiskAmt = bizRiskCategoryParameters.DrLowRiskAmount
@@ -531,7 +531,7 @@ Public Class bRiskCategoryParameters
                             ' For cooperative banks the customer's risk category is refreshed on
                             ' every call that gets this far, whether or not the account's category
                             ' changed.
-                            If bytBankNature = BankNatureEnum.CoopBank Then
+                            If bytBankNature = BankNatureEnum.CoOperativeBank Then
                                 dAccount.UpdateCustomerRiskCategory(CLng(dblAcno), CInt(Val(rsAccount.Rows(0).Item("CustomerNumber").ToString)))
                             End If
                         End If

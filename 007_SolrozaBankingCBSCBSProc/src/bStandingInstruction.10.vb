@@ -475,7 +475,7 @@ Partial Public Class bStandingInstruction
                                         ' are inserted as pending repayments. They are then passed
                                         ' through uDailyTrans, with the charges, interest, penal
                                         ' and principal breakup held in the vs*3 fields.
-                                        If bDailyTrans.VoucherType = VoucherTypesEnum.vtfPAIDVoucher OrElse (lgBankType = BankNatureEnum.bnTypeRRB AndAlso BaseTypeCredit = BaseTypeEnum.bstCashCredit) Then
+                                        If bDailyTrans.VoucherType = VoucherTypesEnum.vtfPAIDVoucher OrElse (lgBankType = BankNatureEnum.RegionalRuralBank AndAlso BaseTypeCredit = BaseTypeEnum.bstCashCredit) Then
 
                                             bDailyTrans.Accounts.GetRecord(bDailyTrans.AcNo, Nothing, 0, 0, True, True)
 

@@ -73,7 +73,7 @@ Partial Public Class uDailyTransactions
                                             'Delete Transaction for Interest Applied transaction
                                             'Change the Amount to be recovered in the Account Master
 
-                                            If GetBankNature() = BankNatureEnum.Bank_Commercial AndAlso .RecInterest > 0 Then
+                                            If GetBankNature() = BankNatureEnum.CommercialBank AndAlso .RecInterest > 0 Then
                                                 ' This runs only for commercial banks, and only
                                                 ' while some recovered interest remains. It passes
                                                 ' the balance left after subtracting this
@@ -218,7 +218,7 @@ Partial Public Class uDailyTransactions
                                 'Delete Transaction for Interest Applied transaction
                                 'Change the Amount to be recovered in the Account Master
 
-                                If GetBankNature() = BankNatureEnum.Bank_Commercial AndAlso .RecInterest > 0 Then
+                                If GetBankNature() = BankNatureEnum.CommercialBank AndAlso .RecInterest > 0 Then
                                     objTrnLoanDetails.RevertIntAppAmt(mvarAcNo, .RecInterest)
                                 End If
 

@@ -658,7 +658,7 @@ Partial Public Class uDailyTransactions
                                             ' transaction date: a limit of 500,000 with a factor
                                             ' of 0.8 gives 400,000. Any other base type leaves
                                             ' all six thresholds at 0.
-                                            If _BankNature = BankNatureEnum.Raldeza Then
+                                            If _BankNature = BankNatureEnum.Raldeza_Bank Then
                                                 curHighRiskDebitAmt = objRiskPara.DrHighRiskAmount
                                                 curMediumRiskDebitAmt = objRiskPara.DrMediumRiskAmount
                                                 curLowRiskDebitAmt = objRiskPara.DrLowRiskAmount

@@ -94,7 +94,7 @@ Partial Public Class uDailyTransactions
 
                                     ' Cooperative banks use the loaded amounts directly,
                                     ' whatever the base type.
-                                    If _BankNature = BankNatureEnum.Cooperative Then
+                                    If _BankNature = BankNatureEnum.CoOperativeBank Then
                                         drhigh = RCP.DrHighRiskAmount
                                         drmed = RCP.DrMediumRiskAmount
                                         drlow = RCP.DrLowRiskAmount

@@ -275,7 +275,7 @@ Partial Public Class uDailyTransactions
             ' Transactions that arrive through a channel (ChannelID not zero) always pass the date
             ' check.
             If ChannelID <> 0 Then Return True
-            If VoucherType = VoucherTypesEnum.gVchGenericVoucher Or VoucherType = 1050 Or VoucherType = 1074 Or ((GetBankNature() = BankNatureEnum.gCoOpCentralBank) And (VoucherType = VoucherTypesEnum.gVchFDIPayment Or VoucherType = VoucherTypesEnum.gVchDailyFDIPayment)) Then
+            If VoucherType = VoucherTypesEnum.gVchGenericVoucher Or VoucherType = 1050 Or VoucherType = 1074 Or ((GetBankNature() = BankNatureEnum.CentralCoopBank) And (VoucherType = VoucherTypesEnum.gVchFDIPayment Or VoucherType = VoucherTypesEnum.gVchDailyFDIPayment)) Then
                 If IsDateNull(ChequeDate) Then
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0113") & "|"
                     Return False
@@ -302,7 +302,7 @@ Partial Public Class uDailyTransactions
         Try
             IsValidChequeNumber = True
             If (VoucherType = VoucherTypesEnum.gVchGenericVoucher Or VoucherType = 1029 Or VoucherType = 1050 Or VoucherType = 1074) = False Then
-                If GetBankNature() <> BankNatureEnum.gCoOpCentralBank Then GoTo Exit_IsValidChequeNumber
+                If GetBankNature() <> BankNatureEnum.CentralCoopBank Then GoTo Exit_IsValidChequeNumber
                 If (VoucherType = VoucherTypesEnum.gVchFDIPayment Or VoucherType = VoucherTypesEnum.gVchDailyFDIPayment) = False Then GoTo Exit_IsValidChequeNumber
             End If
             If VoucherTakenFrom = ModuleTypesEnum.gDepositLoanLinking Or VoucherTakenFrom = ModuleTypesEnum.gPrematureFDClosure Then GoTo Exit_IsValidChequeNumber
@@ -353,7 +353,7 @@ Partial Public Class uDailyTransactions
                 ' The date is checked again, this time with the book's validity period. Callers
                 ' that already ran IsValidChequeDate can therefore get a date message twice.
                 If IsValidChequeDate(ChequeBook.ChequeValidity) = False Then IsValidChequeNumber = False : GoTo Exit_IsValidChequeNumber
-                If GetBankNature() = BankNatureEnum.gCoOpCentralBank Then
+                If GetBankNature() = BankNatureEnum.CentralCoopBank Then
                     If ChequeBook.GetRecordForStopPayTrn(BranchCode, AcNo, ChequeNumber, "") = True Then
                         ErrorStr = ErrorStr & " Cheque Number is Stop-Paid In Given A/c" & " " & "(Multiple)|"
                         IsValidChequeNumber = False
@@ -479,7 +479,7 @@ Exit_IsValidChequeNumber:
             If Accounts.BaseType = BaseTypeEnum.gGeneralLedger Then
                 ' For these bank natures, a GL account must allow cash or transfer. Other bank
                 ' natures skip this test.
-                If GetBankNature() = BankNatureEnum.gIndependentBank OrElse GetBankNature() = BankNatureEnum.gPrimaryAgriCoop OrElse GetBankNature() = BankNatureEnum.gPrimaryCoOpBank OrElse GetBankNature() = BankNatureEnum.gUrbanCoOpBank OrElse GetBankNature() = BankNatureEnum.gStateCoOpBank Then
+                If GetBankNature() = BankNatureEnum.gIndependentBank OrElse GetBankNature() = BankNatureEnum.PrimaryAgriculturalCoOpBank OrElse GetBankNature() = BankNatureEnum.gPrimaryCoOpBank OrElse GetBankNature() = BankNatureEnum.UrbanCooperativeBank OrElse GetBankNature() = BankNatureEnum.StateCooperative Then
                     If Accounts.GLPL.TrnAllow = TransactionAllowTypeEnum.gCashAllowed Or Accounts.GLPL.TrnAllow = TransactionAllowTypeEnum.gTransferAllowed Then
                     Else
                         ErrorStr = ErrorStr & "Credit entry not allowed in this account" & "|"

@@ -81,7 +81,7 @@ Partial Public Class ClsReport2
                 ' restricts both the account rows and the frozen-limit subquery.
                 If mBranchCode <> HOBRANCHCODE Then strCondition = " And A.BranchCode=" & mBranchCode
                 ' Keeps only accounts whose npacode is at most 1, with NULL treated as 0.
-                If getBankNature() = Enums.EnumClass.BankNatureenum.U_C_B Then strCondition = strCondition & " and " & GetIsNullForSQL() & "(am.npacode,0) <= 1"
+                If getBankNature() = Enums.EnumClass.BankNatureenum.UrbanCooperativeBank Then strCondition = strCondition & " and " & GetIsNullForSQL() & "(am.npacode,0) <= 1"
 
                 If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                     ' DPExcess here is power minus the absolute balance, so it is negative when
@@ -237,7 +237,7 @@ Partial Public Class ClsReport2
                                         " where a.BaseType = " & baseType & " and a.acno = am.acno And a.Authorised = 0  and ((" & GetIsNullForSQL() & "(a.status,0)<>9) or (a.status =9 and a.closingdate >='" & GetDateStringForSQL(mvarEnDate, False) & "'))" & _
                                         " and a.acno between " & mStartAcNo & " and " & mEndAcNo & ""
                     If mBranchCode <> HOBRANCHCODE Then strSQL = strSQL & " and a.branchcode=" & mBranchCode
-                    If getBankNature() = Enums.EnumClass.BankNatureenum.U_C_B Then strSQL = strSQL & " and " & GetIsNullForSQL() & "(am.npacode,0) <= 1"
+                    If getBankNature() = Enums.EnumClass.BankNatureenum.UrbanCooperativeBank Then strSQL = strSQL & " and " & GetIsNullForSQL() & "(am.npacode,0) <= 1"
                     strSQL = strSQL & " and b.closingbalance<0 and b.acno=a.acno" & _
                     " and am.acno=b.acno and b.branchcode=a.branchcode"
 

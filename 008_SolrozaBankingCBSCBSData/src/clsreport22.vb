@@ -100,7 +100,7 @@ Partial Public Class ClsReport2
                 End If
                 AddToLog("GetRejectionReasonRegister", strSql)
                 dtTemp = OpenDataTable(strSql, "", True)
-                If getBankNature() = BankNatureEnum.UrbanCoopBank Then
+                If getBankNature() = BankNatureEnum.UrbanCooperativeBank Then
                     Dim Ds As DataRow()
                     ' Master rows for one rejection with comma-separated codes arrive as adjacent
                     ' rows after sorting by ReasonAuto, ReasonCode1. Each row takes the text of

@@ -394,7 +394,7 @@ Partial Public Class dCustomerAlerts : Inherits DataCommon
                 ' A Reason of "-Balance Short In Account" keeps that text for commercial banks and
                 ' becomes "Fund Insufficient." otherwise. Neither branch applies the 20-character
                 ' cut.
-                If mBankNature = BankNatureEnum.Commercial AndAlso pValue.GetKey(i).ToUpper = "Reason".ToUpper AndAlso (CStr(pValue.Get(i) & "").Trim.ToUpper = "-Balance Short In Account".ToUpper) Then
+                If mBankNature = BankNatureEnum.CommercialBank AndAlso pValue.GetKey(i).ToUpper = "Reason".ToUpper AndAlso (CStr(pValue.Get(i) & "").Trim.ToUpper = "-Balance Short In Account".ToUpper) Then
                     bMessage = System.Text.RegularExpressions.Regex.Replace(bMessage, "~" & pValue.GetKey(i) & "~", pValue.Get(i).Trim, System.Text.RegularExpressions.RegexOptions.IgnoreCase Or System.Text.RegularExpressions.RegexOptions.Multiline).Trim
                 ElseIf pValue.GetKey(i).ToUpper = "Reason".ToUpper AndAlso (CStr(pValue.Get(i) & "").Trim.ToUpper = "-Balance Short In Account".ToUpper) Then
                     bMessage = System.Text.RegularExpressions.Regex.Replace(bMessage, "~" & pValue.GetKey(i) & "~", "Fund Insufficient.", System.Text.RegularExpressions.RegexOptions.IgnoreCase Or System.Text.RegularExpressions.RegexOptions.Multiline).Trim

@@ -525,7 +525,7 @@ GoAheadVouchers:
                     .dlyCurrencyAmt = decAmount
                     ' Trn type 6 applies only to Cooperative banks on ATM vouchers; all other
                     ' cases get 3.
-                    If intBankNature = BankNatureEnum.Cooperative AndAlso intVoucherTakenFrom = ModuleTypesEnum.ATM Then
+                    If intBankNature = BankNatureEnum.CoOperativeBank AndAlso intVoucherTakenFrom = ModuleTypesEnum.ATM Then
                         .dlyTrnType = 6
                     Else
                         .dlyTrnType = 3

@@ -161,7 +161,7 @@ Partial Public Class dDailytransactions
                     If pAcType > 2 And decAmount < 0 Then
                         strSQL = "select banknature from bankparameters"
                         dsData = OpenDataTable(strSQL, pConnObj, pTransObj)
-                        If Not dsData.Rows.Count = 0 AndAlso Not dsData.Rows(0).IsNull("banknature") AndAlso dsData.Rows(0).Item("banknature") = BankNatureEnum.Islamic Then
+                        If Not dsData.Rows.Count = 0 AndAlso Not dsData.Rows(0).IsNull("banknature") AndAlso dsData.Rows(0).Item("banknature") = BankNatureEnum.IslamicBank Then
                             ' Messages are appended with a "|" separator, so failures from
                             ' several calls accumulate in ErrorStr.
                             ErrorStr += "Balance Can not be negative, " + CStr(pAcNo) + ", Balance " + CDec(ds.Rows(0).Item("ClosingBalance")).ToString("0.00") + ", Date " + CDate(ds.Rows(0).Item("TrnDate")).ToString("dd/MMM/yyyy", New CultureInfo("en-US")) + "|"
@@ -188,7 +188,7 @@ Partial Public Class dDailytransactions
 
                 strSQL = "select banknature from bankparameters"
                 dsData = OpenDataTable(strSQL, pConnObj, pTransObj)
-                If Not dsData.Rows.Count = 0 AndAlso Not dsData.Rows(0).IsNull("banknature") AndAlso dsData.Rows(0).Item("banknature") = BankNatureEnum.Islamic Then
+                If Not dsData.Rows.Count = 0 AndAlso Not dsData.Rows(0).IsNull("banknature") AndAlso dsData.Rows(0).Item("banknature") = BankNatureEnum.IslamicBank Then
                     If Me.DBType = DataBaseTypeEnum.ORACLE Then
                         strSQL = "select TrnDate," + GetIsNullForSQL() + "(ClosingBalance,0) + " + CStr(decAmount) + " ClosingBalance from Balances where AcNo=" + CStr(pAcNo) + " AND" + _
                             " TrnDate > '" & pTrnDate.ToString(SQLDATEFORMAT(False), usCulture) & "' and (" + GetIsNullForSQL() + "(ClosingBalance,0) + " + CStr(decAmount) + ")<0 and rownum<2 order by trndate"

@@ -431,7 +431,7 @@ Partial Public Class dIntCalc
             'in case of regiondate= Bengali/Hindi..Fetch region date from Region date 
             'HERE TaxBased deductions/basic accountmaster/charges etc., are not fetched for any date
             'Rather, current values are being fecthed and presented in the report
-            If getBankNature() = BankNatureEnum.Cooperative Then
+            If getBankNature() = BankNatureEnum.CoOperativeBank Then
                 gSQLString = "select a.acno,a.name,a.branchcode,b.name as brname,a.actype,at.alphacode as acalpha,a.currencycode, " _
                             & "c.productdate,c.drawingpower,c.crproduct,c.crrate,c.crinterestamt," _
                             & "c.drproduct,c.drrate,c.drinterestamt, " _

@@ -1037,7 +1037,7 @@ Public Class dNewDate
         Try
             Dim sqlStr As String
             mBankNature = CType(Me.getBankNature(), BankNatureEnum)
-            If mBankNature = BankNatureEnum.Urban_Cooperative OrElse mBankNature = BankNatureEnum.NonEliminatingBank OrElse mBankNature = BankNatureEnum.MunicipalBodies Then
+            If mBankNature = BankNatureEnum.UrbanCooperativeBank OrElse mBankNature = BankNatureEnum.NonEliminatingBank OrElse mBankNature = BankNatureEnum.MunicipalBodies Then
                 If mBankNature = BankNatureEnum.NonEliminatingBank Then
                     ' With BankingMethod above 0, only matured deposits with NoOfRenewal 99 or 999
                     ' are added.

@@ -126,7 +126,7 @@ Partial Public Class dPRTProcess
                     ' The cooperative query does not net off reversals and requires an
                     ' InterestPaymentDetail row with intmat 0. PayToAcno therefore comes from that
                     ' row.
-                    If mBankNature = BankNatureEnum.Cooperative Then
+                    If mBankNature = BankNatureEnum.CoOperativeBank Then
                         TS.Append("select a.alphacode,c.acno,d.name,d.resaddress1,d.resaddress2,d.resaddress3,")
                         TS.Append(" d.rescity,d.respin,d.code as Custno,d.contactAddress1,d.contactAddress2,d.contactAddress3,")
                         TS.Append(" d.contactCity,d.contactPin,")
@@ -275,7 +275,7 @@ Partial Public Class dPRTProcess
                 ElseIf lintClosedAcnoInd = 2 Then
                     ' The cooperative layout puts PayToAcno first and takes it from
                     ' InterestPaymentDetail. The non-cooperative layouts return 0 for it.
-                    If mBankNature = BankNatureEnum.Cooperative Then
+                    If mBankNature = BankNatureEnum.CoOperativeBank Then
 
                         TS.Append("select (case when f.IntMat = 0 then  f.PayToAcno else 0 end) as PayToAcno , a.alphacode,c.acno,d.name,d.resaddress1,d.resaddress2,d.resaddress3,")
                         TS.Append(" d.rescity,d.respin,d.code as Custno,d.contactAddress1,d.contactAddress2,d.contactAddress3,")

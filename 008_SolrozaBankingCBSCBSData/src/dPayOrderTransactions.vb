@@ -120,7 +120,7 @@ Public Class dPayOrderTransactions
             End If
             Dim intFromNo As Integer, intToNo As Integer
             ' Islamic banks drop daily rows with crdr 1 unless their denominationflag is non-zero.
-            If getBankNature() = EnumClass.BankNatureEnum.Islamic Then
+            If getBankNature() = EnumClass.BankNatureEnum.IslamicBank Then
                 strSQL = strSQL & " and (d.crdr <> 1 or (d.crdr = 1 and d.denominationflag <> 0)) "
             End If
             ' A bound given on one side only selects that single serial. For example, From 5 with

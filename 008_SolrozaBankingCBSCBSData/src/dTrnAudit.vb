@@ -172,7 +172,7 @@ Public Class dTrnAudit
                             Case 2 'NoValidation
                             Case 3 'BillPayments
                         End Select
-                    Case EnumClass.BankNatureEnum.Islamic
+                    Case EnumClass.BankNatureEnum.IslamicBank
                         If resultCode <> 999 Then
                             ConStr = ConStr & " and tr.ActionCode =" & resultCode
                         End If
