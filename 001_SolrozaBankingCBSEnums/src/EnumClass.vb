@@ -2392,11 +2392,6 @@ Public Class EnumClass
         getTrnAuthorisationAllowed
     End Enum
 
-    Public Enum DETransactionNatureEnum
-        geTrnNatureDr
-        geTrnNatureCr
-    End Enum
-
     Public Enum DETransactionTypeEnum
         getTrnTypeTransfer
     End Enum
@@ -5216,24 +5211,11 @@ Public Class EnumClass
         ReceivableCredited
         ReceivableDebited
         CreditEffect
-        DebitTransfer
-        CreditTransaction
-        Cr
-        Dr
-        CashDr
-        ClgDr
-        CashCr
-        ClgCr
         IntCr
         AccInt
-        DebitTransaction
         PendingCharges
         Crdr
         Dbcr
-        tnDebit
-        tnCredit
-        DebitCash
-        CreditCash
         Receipt
         Payment
         CashDeposit
@@ -5251,10 +5233,7 @@ Public Class EnumClass
         PVPCredit
         InclinationDebit
         Cash
-        Cr_Renamed
-        Dr_Renamed
         GLTransaction
-        GLCr
         PLCr
         Local_Cheque_Issue
         Cheque_Returned
@@ -5265,18 +5244,10 @@ Public Class EnumClass
         CashCredit
         ClearingDebit
         ThirdPartyCredit
-        TrnNatureCashDebit
-        TrnNatureClearingDebit
-        TrnNatureCashCredit
         TrnNatureTransferCredit
-        TrnNatureClearingCredit
         Both
         TransferContra
         BankCharges
-        DrCash
-        DRClg
-        CrCash
-        CRClg
         Withdrawal
         ChequeWithdrawal
         ChequeDeposit
@@ -5293,39 +5264,17 @@ Public Class EnumClass
         SuspenseCredits
         DrLocalAcs
         CrLocalAcs
-        Clearing_Debit
-        Clearing_Credit
-        Transfer_Debit
-        Transfer_Credit
-        Cash_Credit
-        Cash_Debit
         ClearingCredit
-        CashVoucher
-        DrTrf
-        CrTrf
         enClCredit
         enClDebit
         CashSettlement
         TransferSettlement
         eFlg_BR
-        eFlg_Cr
-        eFlg_Dr
         eACTypeBankCode
-        DBTransfer
-        CreditTransfer
         CashWithdrawal
         Contra
-        dtContraDebit
-        dtContraCredit
         Clearing
         LimitPayment
-        TrnCr
-        TrnDr
-        CrClearing
-        CrTransfer
-        DrClearing
-        DrTransfer
-        CashDeposite
         ContraCredit
         ContraDebit
         DebitContraPayment
@@ -5338,73 +5287,33 @@ Public Class EnumClass
         DebitTransferReversal
         CreditTransferTo
         DebitTransferTo
-        cBoth
-        cDebit
         Advances
-        tnCash
-        tnTransfer
-        tnCashDebit
-        tnTransferDebit
-        Credit_ByCash
-        Debit_ByTransfer
         Provision
         PenalBaseInterestForBackDatedInt
         CreditBalanceChargeRecoverNoClBal
-        Credited
-        Debited
-        TrnNatureCredit
-        TrnNatureDebit
-        CreditTrn
-        DebitTrn
-        DrDebit
-        CrCredit
         Interest_Payable
         Penal
-        fcmcredit
-        fcmdebit
         enmNCrDr
         enmNDr
         JournalDebit
-        eDebit
-        eCredit
-        DebitNature
-        CreditNature
-        CashCreditNature
         enLiabilityCredit
         enAssetDebit
-        tNatureCashWithdrawal
         tNatureClearingOW
-        tNatureCreditTransfer
-        tNatureCashDeposit
         tNatureClearingIW
-        tNatureDebitTransfer
-        Dr_3
         NonFundBased_OTC_DebitMarketAmt
         NonFundBased_OTC_CreditDueTo
         WithdrawalByTransfer
-        ClearingDr
-        WithdrawalByCash
-        DepositByCash
         DepositByTransfer
-        ClearingCr
         tnfCredit
         tnfDebit
-        IsDebit
-        IsCredit
-        SIDebit
-        SICredit
         DebitByBCPO
-        ContraEntry
         CreditByBCP
         CreditByLocalClearing
         Radjust
         Padjust
-        CreditByTransfer
         CrByTransfer
         OtherBankBusinessCredit
         OtherBankBusinessDebit
-        enmTrnNatureDebit
-        enmTrnNatureCredit
         AccountReceivableDebit
         Internal
         AccountReceivableCredit
@@ -5413,60 +5322,28 @@ Public Class EnumClass
         CashB
         LocalC
         NA
-        TransactionNatureCredit
-        TransactionNatureDebit
         CORRECTIONCR
         TRNOUTCREDIT
-        enuCashWithdrawal
-        enuCashDeposit
         enuClgProcessingDr
         enuClgProcessingCr
-        enuTrfCr
-        enuTrfDr
-        Debits
         GLCredit
         LoanRecovery
         GLDebit
         OpeningBalanceCredit
         OpeningBalanceDebit
         UnclearedBalanceCredit
-        CreditByCash
-        CreditClearing
-        DebitClearing
-        Withdraw
-        CashWithdraw
-        DrTfr
-        CrTfr
         System
         DebitByCheque
-        TrTransfer
-        enmCash
-        enmClearing
-        enmTransfer
         enmReverseCash
         enmReverseTransfer
         enmReverseClearing
-        trnCredit
-        trnCash
-        trnClearing
-        trnTransfer
-        gCredit
-        gDebit
         CashOut
         ClearingOut
         ClearingIn
         LocalClearingOut
         DrAdj
-        CrDr_Cr
         CrDr_Ct
-        CrDr_Dr
         CrDr_Dt
-        Credit_Cash
-        Credit_Clearing
-        Credit_Transfer
-        Debit_Cash
-        Debit_Clearing
-        Debit_Transfer
         Virtual
         dtChargesDebit
         dtChargesCredit
@@ -5546,10 +5423,8 @@ Public Class EnumClass
         Debit
         Credit
         Funds_Realized
-        TrnTypeTransfer
         VarCharges
         acTypeDr
-        GLTransactions
         Credittransfer
         FdExtension
         CLEARING
@@ -5560,28 +5435,20 @@ Public Class EnumClass
         ChargesEffect
         Cash_Coupon
         IR_Returned_Charges
-        CashTrans
-        TransferTrans
         LoanIssueDue
         LoanIssueWithMarginDue
         tFreeze
         SystemGenerated
-        CashTransaction
-        ClearingTransaction
-        TransferTransaction
     End Enum
 
     Public Enum TransactionTypesEnum
         CardIssueCharges
         ARSInwardCHQReturn
         Cr_Return
-        ClearingTransaction
         GeneralLedgerTrn
         GeneralTransaction
         InterBranch
         Other
-        ttCash
-        ttTransfer
         ttNarration
         ttInterestPayment
         Contra
@@ -5594,10 +5461,7 @@ Public Class EnumClass
         Interest
         TDS
         IntRec7Dep
-        ClgTransaction
-        enmTrnTypeTransfer
         Clearing
-        ttfTransfer
         ttfLockerReceipt
         TransferDebit
         GovtChallan
@@ -5605,7 +5469,6 @@ Public Class EnumClass
         FundsTransfered
         Charges
         LoanEITransfer
-        InterBranchVoucher
         FreeFurnSupervision
         FDIXO
         LoanRev
@@ -7602,10 +7465,6 @@ Public Class EnumClass
 
     Public Enum enumEBankAvailability
         Allowed
-    End Enum
-
-    Public Enum TransactionNature
-        Credit
     End Enum
 
     Public Enum enuTransactionType

@@ -138,7 +138,7 @@ Partial Public Class BusinessCommon
                     If blnIsReceivablePartyDebit Then
                         If pObjDaily.crdr = TransactionNatureEnum.CreditEffect Then
                             .CrDr = TransactionNatureEnum.ReceivableDebited
-                        ElseIf pObjDaily.crdr = TransactionNatureEnum.DebitTransfer Then
+                        ElseIf pObjDaily.crdr = TransactionNatureEnum.TransferDebit Then
                             .CrDr = TransactionNatureEnum.ReceivableCredited
                         End If
                     End If
@@ -156,13 +156,13 @@ Partial Public Class BusinessCommon
                 With objdailytrn 'gl recievable
                     .AcNo = dblReceivableGlacno
                     If blnCashCrossCurrency = True AndAlso (pObjDaily.crdr = TransactionNatureEnum.CreditEffect _
-                            OrElse pObjDaily.crdr = TransactionNatureEnum.DebitTransfer) Then
+                            OrElse pObjDaily.crdr = TransactionNatureEnum.TransferDebit) Then
                         ' The +2 offset moves CreditEffect and DebitTransfer to other
                         ' TransactionNatureEnum members, so those members must keep their numeric
                         ' distance in that enum.
                         .CrDr = CInt(.CrDr) + 2
                     ElseIf bankNature = BankNatureEnum.Banking AndAlso (pObjDaily.crdr = TransactionNatureEnum.CreditEffect _
-                           OrElse pObjDaily.crdr = TransactionNatureEnum.DebitTransfer) Then
+                           OrElse pObjDaily.crdr = TransactionNatureEnum.TransferDebit) Then
                         .CrDr = pObjDaily.crdr + 2
                     Else
                         .CrDr = pObjDaily.crdr
@@ -180,7 +180,7 @@ Partial Public Class BusinessCommon
                     If blnIsReceivablePartyDebit Then
                         .TrnType = 21
                         If pObjDaily.crdr = TransactionNatureEnum.CreditEffect _
-                            OrElse pObjDaily.crdr = TransactionNatureEnum.DebitTransfer Then
+                            OrElse pObjDaily.crdr = TransactionNatureEnum.TransferDebit Then
                             .CrDr = pObjDaily.crdr + 2
                         End If
                     End If
@@ -197,7 +197,7 @@ Partial Public Class BusinessCommon
                     .AcNo = dblIntPlAcno
                     If (blnCashCrossCurrency = True Or bankNature = BankNatureEnum.Banking) _
                         AndAlso (pObjDaily.crdr = TransactionNatureEnum.CreditEffect _
-                            OrElse pObjDaily.crdr = TransactionNatureEnum.DebitTransfer) Then
+                            OrElse pObjDaily.crdr = TransactionNatureEnum.TransferDebit) Then
                         .CrDr = CInt(.CrDr) + 2
                     Else
                         .CrDr = pObjDaily.crdr

@@ -64,7 +64,7 @@ Partial Public Class bAcClosing
                                                 ' example, pAmount -1000 with ClosingCharges 50
                                                 ' gives a credit of 1050.
                                                 .Amount = Math.Abs(pAmount) + ClosingCharges
-                                                .CrDr = EnumClass.TransactionNatureEnum.CreditTransaction
+                                                .CrDr = EnumClass.TransactionNatureEnum.Credit
                                                 .Particulars = ""
                                                 .TrnType = EnumClass.TrnTypeEnum.ClearingTransfer
                                                 .OperatorID = pOpr

@@ -97,7 +97,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
 
             ' The transfer-account checks apply only when the settlement nature is plain Cr or Dr;
             ' cash and clearing natures go straight to posting.
-            If CBool(iNeedToUpdateAmt) AndAlso CBool(dtAcclosing.Rows(0)("ClosingCrDr") = TransactionNatureEnum.Cr Or dtAcclosing.Rows(0)("ClosingCrDr") = TransactionNatureEnum.Dr) Then
+            If CBool(iNeedToUpdateAmt) AndAlso CBool(dtAcclosing.Rows(0)("ClosingCrDr") = TransactionNatureEnum.Credit Or dtAcclosing.Rows(0)("ClosingCrDr") = TransactionNatureEnum.Debit) Then
 
 
                 ' A transfer settlement must name a target account, so a null or zero
@@ -144,7 +144,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                         ' When the settlement debits the transfer account, the entry is staged on
                         ' oDailyTrans only to run IsValidForBalanceShort. Nothing is inserted
                         ' here; the real posting happens inside the transaction scope.
-                        If dtAcclosing.Rows(0)("ClosingCrDr") = TransactionNatureEnum.Dr Then
+                        If dtAcclosing.Rows(0)("ClosingCrDr") = TransactionNatureEnum.Debit Then
 
                             With oDailyTrans
 
@@ -157,7 +157,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                                 .Amount = Val(dtAcclosing.Rows(0)("ClosingAmount") & "")
 
 
-                                .CrDr = TransactionNatureEnum.Dr
+                                .CrDr = TransactionNatureEnum.Debit
                                 .Particulars = ""
 
                                 .TrnType = 3
@@ -263,7 +263,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             ' Each posted entry appends "TrnAuto : AcNo   Amount", then Cr or Dr
                             ' and a "|" separator; natures below CashDr print as Cr. For example,
                             ' entry 51 on account 1002 for a 250 debit adds "51 : 1002   250Dr|".
-                            strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
+                            strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDebit, "Cr", "Dr") & "|"
                         End With
 
                         ' With no commission or exchange, the existing PO/DD batch is only
@@ -277,7 +277,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                                 .TrnDate = AccountClosingDate
 
                                 .Amount = IIf(IsDBNull(dblTotAmount), 0, dblTotAmount)
-                                .CrDr = TransactionNatureEnum.Dr
+                                .CrDr = TransactionNatureEnum.Debit
                                 .TrnType = 3
                                 .Particulars = " Transfer for Commission on PO/DD while Ac closing : AcNo = " & .RemitDetails.Acno
                                 .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
@@ -299,7 +299,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                                 ' does not. The same test guards most entries below.
                                 If .Amount Then
                                     If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
-                                        strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
+                                        strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDebit, "Cr", "Dr") & "|"
                                     End If
                                 End If
 
@@ -313,7 +313,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
 
                                 .Amount = IIf(IsDBNull(dblTotAmount), 0, dblTotAmount) + tmpTotal
                                 .Amount = tmpTotal
-                                .CrDr = TransactionNatureEnum.Dr
+                                .CrDr = TransactionNatureEnum.Debit
                                 .TrnType = 3
                                 .Particulars = " Transfer for PO/DD on Ac close : AcNo = " & .RemitDetails.Acno
                                 .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
@@ -338,14 +338,14 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                                             If .PassTransferBatch(TransactionPassRejectEnum.Pass, iTrnNo, iBranch, Nothing) Then
                                             End If
 
-                                            strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
+                                            strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDebit, "Cr", "Dr") & "|"
 
                                         End If
                                     Else
                                         ' On this path the PO/DD principal is not inserted again;
                                         ' batch iTrnNo is authorised as already recorded.
                                         .PassTransferBatch(TransactionPassRejectEnum.Pass, iTrnNo, iBranch, Nothing)
-                                        strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
+                                        strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDebit, "Cr", "Dr") & "|"
 
                                     End If
                                 End If
@@ -354,7 +354,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                         Else
                             With oDailyTrans
                                 .PassTransferBatch(TransactionPassRejectEnum.Pass, iTrnNo, iBranch, Nothing)
-                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
+                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDebit, "Cr", "Dr") & "|"
                             End With
                         End If
                     End If
@@ -388,7 +388,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
 
                             ' Cheque details apply only to a debit. Without a cheque number,
                             ' number 0 and the transaction date are used.
-                            If .CrDr = TransactionNatureEnum.Dr Then
+                            If .CrDr = TransactionNatureEnum.Debit Then
 
                                 If IsDBNull(dtAcclosing.Rows(0)("ClosingChequeNo")) OrElse Trim(dtAcclosing.Rows(0)("ClosingChequeNo")) = "" Then
                                     .ChequeNumber = 0
@@ -415,7 +415,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .VoucherType = VoucherTypesEnum.BDAC
 
                             .InsertUpdateRecord(DataUpdateEnum.Insert)
-                            strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
+                            strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDebit, "Cr", "Dr") & "|"
                         End With
 
                     End If
@@ -448,7 +448,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                         ' carries the recalculated charge beside it and is reset to 0 after the
                         ' insert so later entries do not inherit it.
                         .Amount = IIf(IsDBNull(dtAcclosing.Rows(0)("ClosingCharges")), 0, dtAcclosing.Rows(0)("ClosingCharges"))
-                        .CrDr = TransactionNatureEnum.Dr
+                        .CrDr = TransactionNatureEnum.Debit
                         .TrnType = 3
                         .Particulars = " Closing Charges : AcNo = " & dtAcclosing.Rows(0)("Acno")
                         .OperatorID = dtAcclosing.Rows(0)("ClosingOperator")
@@ -465,7 +465,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                         .VoucherType = VoucherTypesEnum.BDAC
                         If .Amount Then
                             .ActualCharge = dblServiceCharges
-                            strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
+                            strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDebit, "Cr", "Dr") & "|"
                             .InsertUpdateRecord(DataUpdateEnum.Insert)
 
                             ' trnDailtAuto becomes the DailyTrnNo stored on the closing record at
@@ -498,7 +498,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .ChequeNumber = 0
                             .ChequeDate = .TrnDate
                             .Amount = IIf(IsDBNull(dtAcclosing.Rows(0)("ClosingCharges")), 0, dtAcclosing.Rows(0)("ClosingCharges"))
-                            .CrDr = TransactionNatureEnum.Cr
+                            .CrDr = TransactionNatureEnum.Credit
                             .TrnType = 3
                             .Particulars = " Closing Charges : AcNo = " & dtAcclosing.Rows(0)("Acno")
                             .OperatorID = dtAcclosing.Rows(0)("ClosingOperator")
@@ -522,7 +522,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
 
                             If .Amount Then
                                 .ActualCharge = dblServiceCharges
-                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
+                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDebit, "Cr", "Dr") & "|"
                                 .InsertUpdateRecord(DataUpdateEnum.Insert)
                                 ' Records the computed charge against the posted amount for this
                                 ' entry, together with code 38 and the pattern fields.
@@ -545,7 +545,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                         .ChequeNumber = 0
                         .ChequeDate = .TrnDate
                         .Amount = IIf(IsDBNull(dtAcclosing.Rows(0)("ClosingPeriodChg")), 0, dtAcclosing.Rows(0)("ClosingPeriodChg"))
-                        .CrDr = TransactionNatureEnum.Dr
+                        .CrDr = TransactionNatureEnum.Debit
                         .TrnType = 3
                         .Particulars = " Periodical Closing Charges : AcNo = " & dtAcclosing.Rows(0)("Acno")
                         .OperatorID = dtAcclosing.Rows(0)("ClosingOperator")
@@ -562,7 +562,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                         .VoucherType = VoucherTypesEnum.BDAC
 
                         If .Amount Then
-                            strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
+                            strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDebit, "Cr", "Dr") & "|"
                             .InsertUpdateRecord(DataUpdateEnum.Insert)
                         End If
                     End With
@@ -575,7 +575,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .ChequeNumber = 0
                             .ChequeDate = .TrnDate
                             .Amount = IIf(IsDBNull(dtAcclosing.Rows(0)("ClosingPeriodChg")), 0, dtAcclosing.Rows(0)("ClosingPeriodChg"))
-                            .CrDr = TransactionNatureEnum.Cr
+                            .CrDr = TransactionNatureEnum.Credit
                             .TrnType = 3
                             .Particulars = " Periodical Closing Charges : AcNo = " & dtAcclosing.Rows(0)("Acno")
                             .OperatorID = dtAcclosing.Rows(0)("ClosingOperator")
@@ -591,7 +591,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                             .VoucherType = VoucherTypesEnum.BDAC
                             If .Amount Then
-                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
+                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDebit, "Cr", "Dr") & "|"
                                 .InsertUpdateRecord(DataUpdateEnum.Insert)
                             End If
                         End If
@@ -604,7 +604,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                         .ChequeNumber = 0
                         .ChequeDate = .TrnDate
                         .Amount = IIf(IsDBNull(dtAcclosing.Rows(0)("MinBalChg")), 0, dtAcclosing.Rows(0)("MinBalChg"))
-                        .CrDr = TransactionNatureEnum.Dr
+                        .CrDr = TransactionNatureEnum.Debit
                         .TrnType = 3
                         .Particulars = "Minimum Balance - Closing Charges : AcNo = " & dtAcclosing.Rows(0)("Acno")
                         .OperatorID = dtAcclosing.Rows(0)("ClosingOperator")
@@ -620,7 +620,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                         .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                         .VoucherType = VoucherTypesEnum.BDAC
                         If .Amount Then
-                            strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
+                            strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDebit, "Cr", "Dr") & "|"
                             .InsertUpdateRecord(DataUpdateEnum.Insert)
                         End If
                     End With
@@ -633,7 +633,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .ChequeNumber = 0
                             .ChequeDate = .TrnDate
                             .Amount = IIf(IsDBNull(dtAcclosing.Rows(0)("MinBalChg")), 0, dtAcclosing.Rows(0)("MinBalChg"))
-                            .CrDr = TransactionNatureEnum.Cr
+                            .CrDr = TransactionNatureEnum.Credit
                             .TrnType = 3
                             .Particulars = "Minimum Balance - Closing Charges : AcNo = " & dtAcclosing.Rows(0)("Acno")
                             .OperatorID = dtAcclosing.Rows(0)("ClosingOperator")
@@ -649,7 +649,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                             .VoucherType = VoucherTypesEnum.BDAC
                             If .Amount Then
-                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
+                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDebit, "Cr", "Dr") & "|"
                                 .InsertUpdateRecord(DataUpdateEnum.Insert)
                             End If
                         End If
@@ -663,7 +663,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                         .ChequeNumber = 0
                         .ChequeDate = .TrnDate
                         .Amount = IIf(IsDBNull(dtAcclosing.Rows(0)("AvgBalChg")), 0, dtAcclosing.Rows(0)("AvgBalChg"))
-                        .CrDr = TransactionNatureEnum.Dr
+                        .CrDr = TransactionNatureEnum.Debit
                         .TrnType = 3
                         .Particulars = "Average Balance - Closing Charges : AcNo = " & dtAcclosing.Rows(0)("Acno")
                         .OperatorID = dtAcclosing.Rows(0)("ClosingOperator")
@@ -679,7 +679,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                         .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                         .VoucherType = VoucherTypesEnum.BDAC
                         If .Amount Then
-                            strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
+                            strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDebit, "Cr", "Dr") & "|"
                             .InsertUpdateRecord(DataUpdateEnum.Insert)
                         End If
                     End With
@@ -692,7 +692,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .ChequeNumber = 0
                             .ChequeDate = .TrnDate
                             .Amount = IIf(IsDBNull(dtAcclosing.Rows(0)("AvgBalChg")), 0, dtAcclosing.Rows(0)("AvgBalChg"))
-                            .CrDr = TransactionNatureEnum.Cr
+                            .CrDr = TransactionNatureEnum.Credit
                             .TrnType = 3
                             .Particulars = "Average Balance - Closing Charges : AcNo = " & dtAcclosing.Rows(0)("Acno")
                             .OperatorID = dtAcclosing.Rows(0)("ClosingOperator")
@@ -708,7 +708,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                             .VoucherType = VoucherTypesEnum.BDAC
                             If .Amount Then
-                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
+                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDebit, "Cr", "Dr") & "|"
                                 .InsertUpdateRecord(DataUpdateEnum.Insert)
                             End If
                         End If
@@ -726,7 +726,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .ChequeNumber = 0
                             .ChequeDate = .TrnDate
                             .Amount = Val(dr("ChargesAmount") & "")
-                            .CrDr = TransactionNatureEnum.Dr
+                            .CrDr = TransactionNatureEnum.Debit
                             .TrnType = 3
                             .Particulars = " Closing Charges : AcNo = " & dtAcclosing.Rows(0)("Acno")
                             .OperatorID = dtAcclosing.Rows(0)("ClosingOperator")
@@ -743,7 +743,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .VoucherType = VoucherTypesEnum.BDAC
 
                             If .Amount Then
-                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
+                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDebit, "Cr", "Dr") & "|"
                                 .InsertUpdateRecord(DataUpdateEnum.Insert)
                                 trnDailtAuto = oDailyTrans.TrnAuto
                                 .ActualCharge = 0
@@ -765,7 +765,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                                 .ChequeNumber = 0
                                 .ChequeDate = .TrnDate
                                 .Amount = Val(dr("ChargesAmount") & "")
-                                .CrDr = TransactionNatureEnum.Cr
+                                .CrDr = TransactionNatureEnum.Credit
                                 .TrnType = 3
                                 .Particulars = " Closing Charges : AcNo = " & dtAcclosing.Rows(0)("Acno")
                                 .OperatorID = dtAcclosing.Rows(0)("ClosingOperator")
@@ -781,7 +781,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                                 .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                                 .VoucherType = VoucherTypesEnum.BDAC
                                 If .Amount Then
-                                    strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
+                                    strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDebit, "Cr", "Dr") & "|"
                                     .InsertUpdateRecord(DataUpdateEnum.Insert)
                                     .ActualCharge = 0
                                 End If
@@ -827,7 +827,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .ChequeDate = .TrnDate
                             .TrnDate = AccountClosingDate
                             .Amount = IIf(IsDBNull(.Accounts.AccountMaster.DrInterest), 0, .Accounts.AccountMaster.DrInterest)
-                            .CrDr = TransactionNatureEnum.Dr
+                            .CrDr = TransactionNatureEnum.Debit
                             .TrnType = 21
 
                             If GetBankNature() = 11 Then
@@ -848,7 +848,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                             .VoucherType = VoucherTypesEnum.BDAC
                             If .Amount Then
-                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
+                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDebit, "Cr", "Dr") & "|"
                                 .InsertUpdateRecord(DataUpdateEnum.Insert)
                             End If
 
@@ -858,7 +858,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .AcNo = oAccType.InterestReceivedAccount
                             .TrnDate = AccountClosingDate
                             .Amount = IIf(IsDBNull(.Accounts.AccountMaster.DrInterest), 0, .Accounts.AccountMaster.DrInterest)
-                            .CrDr = TransactionNatureEnum.Cr
+                            .CrDr = TransactionNatureEnum.Credit
                             .TrnType = 21
 
                             If GetBankNature() = 11 Then
@@ -877,7 +877,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                             .VoucherType = VoucherTypesEnum.BDAC
                             If .Amount Then
-                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
+                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDebit, "Cr", "Dr") & "|"
                                 .InsertUpdateRecord(DataUpdateEnum.Insert)
                             End If
                         End If
@@ -899,7 +899,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .ChequeDate = .TrnDate
 
                             .Amount = IIf(IsDBNull(.Accounts.AccountMaster.InterestInd7), 0, .Accounts.AccountMaster.InterestInd7)
-                            .CrDr = TransactionNatureEnum.Dr
+                            .CrDr = TransactionNatureEnum.Debit
                             .TrnType = 21
                             If GetBankNature() = 11 Then
                                 .Particulars = " OD Interest on Account"
@@ -917,7 +917,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                             .VoucherType = VoucherTypesEnum.BDAC
                             If .Amount Then
-                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
+                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDebit, "Cr", "Dr") & "|"
                                 .InsertUpdateRecord(DataUpdateEnum.Insert)
                             End If
 
@@ -928,7 +928,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .ChequeNumber = 0
                             .ChequeDate = .TrnDate
                             .Amount = IIf(IsDBNull(.Accounts.AccountMaster.InterestInd7), 0, .Accounts.AccountMaster.InterestInd7)
-                            .CrDr = TransactionNatureEnum.Cr
+                            .CrDr = TransactionNatureEnum.Credit
                             .TrnType = 21
                             If GetBankNature() = 11 Then
                                 .Particulars = " OD Interest on Account"
@@ -947,7 +947,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                             .VoucherType = VoucherTypesEnum.BDAC
                             If .Amount Then
-                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
+                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDebit, "Cr", "Dr") & "|"
                                 .InsertUpdateRecord(DataUpdateEnum.Insert)
 
                                 'roll back intrest entries
@@ -958,14 +958,14 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                                     ' amount. Particulars are appended to, so the receivable
                                     ' entry's text also contains the payable entry's text.
                                     .AcNo = oAccType.InterestPayableAccount
-                                    .CrDr = TransactionNatureEnum.Dr
+                                    .CrDr = TransactionNatureEnum.Debit
                                     .TrnType = 3
 
                                     .Particulars = .Particulars & " Payable Revers For A/c " & .AcNo
                                     .VoucherType = VoucherTypesEnum.BDAC
                                     .InsertUpdateRecord(DataUpdateEnum.Insert)
                                     .AcNo = oAccType.InterestReceivableGLAcno
-                                    .CrDr = TransactionNatureEnum.Cr
+                                    .CrDr = TransactionNatureEnum.Credit
                                     .TrnType = 3
                                     .Particulars = .Particulars & " Receivable Revers For A/c " & .AcNo
                                     .VoucherType = VoucherTypesEnum.BDAC
@@ -996,7 +996,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .ChequeDate = .TrnDate
 
                             .Amount = IIf(IsDBNull(.Accounts.AccountMaster.PenalInterestInd7), 0, .Accounts.AccountMaster.PenalInterestInd7)
-                            .CrDr = TransactionNatureEnum.Dr
+                            .CrDr = TransactionNatureEnum.Debit
                             .TrnType = 21
                             .Particulars = " Extra Interest on Account"
 
@@ -1010,7 +1010,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                             .VoucherType = VoucherTypesEnum.BDAC
                             If .Amount Then
-                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
+                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDebit, "Cr", "Dr") & "|"
                                 .InsertUpdateRecord(DataUpdateEnum.Insert)
                             End If
 
@@ -1020,7 +1020,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .ChequeNumber = 0
                             .ChequeDate = .TrnDate
                             .Amount = IIf(IsDBNull(.Accounts.AccountMaster.PenalInterestInd7), 0, .Accounts.AccountMaster.PenalInterestInd7)
-                            .CrDr = TransactionNatureEnum.Cr
+                            .CrDr = TransactionNatureEnum.Credit
                             .TrnType = 21
                             .Particulars = " Extra Interest from Account " & Acno
                             .OperatorID = dtAcclosing.Rows(0)("ClosingOperator")
@@ -1033,21 +1033,21 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                             .VoucherType = VoucherTypesEnum.BDAC
                             If .Amount Then
-                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
+                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDebit, "Cr", "Dr") & "|"
                                 .InsertUpdateRecord(DataUpdateEnum.Insert)
 
                                 'roll back intrest entries
 
                                 If GetBankNature() = 11 Then
                                     .AcNo = oAccType.PenalIntPayableAccount
-                                    .CrDr = TransactionNatureEnum.Dr
+                                    .CrDr = TransactionNatureEnum.Debit
                                     .TrnType = 3
 
                                     .Particulars = .Particulars & " Payable Revers For A/c " & .AcNo
                                     .VoucherType = VoucherTypesEnum.BDAC
                                     .InsertUpdateRecord(DataUpdateEnum.Insert)
                                     .AcNo = oAccType.PenalIntReceivableGLAcno
-                                    .CrDr = TransactionNatureEnum.Cr
+                                    .CrDr = TransactionNatureEnum.Credit
                                     .TrnType = 3
                                     .Particulars = .Particulars & " Receivable Revers For A/c " & .AcNo
                                     .VoucherType = VoucherTypesEnum.BDAC
@@ -1073,7 +1073,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
 
 
                                 .Amount = IIf(IsDBNull(.Accounts.AccountMaster.UnrecoverCharg), 0, .Accounts.AccountMaster.UnrecoverCharg)
-                                .CrDr = TransactionNatureEnum.Dr
+                                .CrDr = TransactionNatureEnum.Debit
                                 .TrnType = 15
                                 .Particulars = " Other Charges on Account"
 
@@ -1088,7 +1088,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                                 .VoucherType = VoucherTypesEnum.BDAC
 
                                 If .Amount Then
-                                    strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
+                                    strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDebit, "Cr", "Dr") & "|"
                                     .InsertUpdateRecord(DataUpdateEnum.Insert)
                                 End If
 
@@ -1099,7 +1099,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                                 .ChequeNumber = 0
                                 .ChequeDate = .TrnDate
                                 .Amount = IIf(IsDBNull(.Accounts.AccountMaster.UnrecoverCharg), 0, .Accounts.AccountMaster.UnrecoverCharg)
-                                .CrDr = TransactionNatureEnum.Cr
+                                .CrDr = TransactionNatureEnum.Credit
                                 .TrnType = 15
                                 .Particulars = " Other Charges from Account " & Acno
                                 .OperatorID = dtAcclosing.Rows(0)("ClosingOperator")
@@ -1112,17 +1112,17 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                                 .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                                 .VoucherType = VoucherTypesEnum.BDAC
                                 If .Amount Then
-                                    strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
+                                    strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDebit, "Cr", "Dr") & "|"
                                     .InsertUpdateRecord(DataUpdateEnum.Insert)
                                     If GetBankNature() = 11 OrElse GetBankNature() = 20 Then
                                         .AcNo = oAccType.ChargesPayableAcno
-                                        .CrDr = TransactionNatureEnum.Dr
+                                        .CrDr = TransactionNatureEnum.Debit
                                         .TrnType = 3
                                         .Particulars = .Particulars & " Payable Revers For A/c " & .AcNo
                                         .VoucherType = VoucherTypesEnum.BDAC
                                         .InsertUpdateRecord(DataUpdateEnum.Insert)
                                         .AcNo = oAccType.ChargesReceivableAcno
-                                        .CrDr = TransactionNatureEnum.Cr
+                                        .CrDr = TransactionNatureEnum.Credit
                                         .TrnType = 3
                                         .Particulars = .Particulars & " Receivable Revers For A/c " & .AcNo
                                         .VoucherType = VoucherTypesEnum.BDAC
@@ -1132,7 +1132,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                                     ' with TrnType 31 under voucher type BISP.
                                     If GetBankNature() = 20 Then
                                         .AcNo = Acno
-                                        .CrDr = TransactionNatureEnum.Cr
+                                        .CrDr = TransactionNatureEnum.Credit
                                         .TrnType = 31
                                         .Particulars = .Particulars & " Charges" & Acno
                                         .VoucherType = VoucherTypesEnum.BISP
@@ -1161,7 +1161,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
 
 
                             .Amount = IIf(IsDBNull(.Accounts.AccountMaster.InsuranceChg), 0, .Accounts.AccountMaster.InsuranceChg)
-                            .CrDr = TransactionNatureEnum.Cr
+                            .CrDr = TransactionNatureEnum.Credit
 
                             .TrnType = 32
                             .Particulars = " Insurance Charges on Account"
@@ -1177,18 +1177,18 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .VoucherType = VoucherTypesEnum.BDAC
 
                             If .Amount Then
-                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
+                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDebit, "Cr", "Dr") & "|"
                                 .InsertUpdateRecord(DataUpdateEnum.Insert)
 
 
-                                .CrDr = TransactionNatureEnum.Dr
+                                .CrDr = TransactionNatureEnum.Debit
                                 .TrnType = 15
                                 .InsertUpdateRecord(DataUpdateEnum.Insert)
                             End If
                             If .Amount <> 0 AndAlso GetBankNature() = 11 Then
 
                                 .AcNo = oAccType.InsuranceChgReceivableAcno
-                                .CrDr = TransactionNatureEnum.Cr
+                                .CrDr = TransactionNatureEnum.Credit
                                 .TrnType = 3
                                 .Particulars = .Particulars & " Receivable Revers For A/c " & .AcNo
                                 .VoucherType = VoucherTypesEnum.BDAC
@@ -1212,7 +1212,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .ChequeDate = .TrnDate
 
                             .Amount = IIf(IsDBNull(.Accounts.AccountMaster.NPAInterest), 0, .Accounts.AccountMaster.NPAInterest)
-                            .CrDr = TransactionNatureEnum.Dr
+                            .CrDr = TransactionNatureEnum.Debit
                             .TrnType = 21
                             .Particulars = " NPA Interest on Account"
 
@@ -1230,7 +1230,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .VoucherType = VoucherTypesEnum.BDAC
 
                             If .Amount Then
-                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
+                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDebit, "Cr", "Dr") & "|"
                                 .InsertUpdateRecord(DataUpdateEnum.Insert)
                             End If
 
@@ -1242,7 +1242,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .ChequeNumber = 0
                             .ChequeDate = .TrnDate
                             .Amount = IIf(IsDBNull(.Accounts.AccountMaster.NPAInterest), 0, .Accounts.AccountMaster.NPAInterest)
-                            .CrDr = TransactionNatureEnum.Cr
+                            .CrDr = TransactionNatureEnum.Credit
                             .TrnType = 21
                             .Particulars = " NPA Interest from Account " & Acno
 
@@ -1257,19 +1257,19 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                             .VoucherType = VoucherTypesEnum.BDAC
                             If .Amount Then
-                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
+                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDebit, "Cr", "Dr") & "|"
                                 .InsertUpdateRecord(DataUpdateEnum.Insert)
 
                                 If GetBankNature() = 11 Then
                                     .AcNo = oAccType.NPAPayable
-                                    .CrDr = TransactionNatureEnum.Dr
+                                    .CrDr = TransactionNatureEnum.Debit
                                     .TrnType = 3
                                     .Particulars = .Particulars & " Payable Revers For A/c " & .AcNo
                                     .VoucherType = VoucherTypesEnum.BDAC
                                     .InsertUpdateRecord(DataUpdateEnum.Insert)
 
                                     .AcNo = oAccType.NPAReceivable
-                                    .CrDr = TransactionNatureEnum.Cr
+                                    .CrDr = TransactionNatureEnum.Credit
                                     .TrnType = 3
                                     .Particulars = .Particulars & " Receivable Revers For A/c " & .AcNo
                                     .VoucherType = VoucherTypesEnum.BDAC
@@ -1295,7 +1295,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
 
                             .Amount = IIf(IsDBNull(.Accounts.AccountMaster.PenalInterest), 0, .Accounts.AccountMaster.PenalInterest)
 
-                            .CrDr = TransactionNatureEnum.Dr
+                            .CrDr = TransactionNatureEnum.Debit
                             .TrnType = 21
 
 
@@ -1314,14 +1314,14 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                             .VoucherType = VoucherTypesEnum.BDAC
                             If .Amount Then
-                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
+                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDebit, "Cr", "Dr") & "|"
                                 .InsertUpdateRecord(DataUpdateEnum.Insert)
                             End If
                             .BranchCode = iBranch
                             .AcNo = oAccType.PenalInterestAccount
                             .TrnDate = AccountClosingDate
                             .Amount = IIf(IsDBNull(.Accounts.AccountMaster.PenalInterest), 0, .Accounts.AccountMaster.PenalInterest)
-                            .CrDr = TransactionNatureEnum.Cr
+                            .CrDr = TransactionNatureEnum.Credit
                             .TrnType = 21
                             If GetBankNature() = 11 Then
                                 .Particulars = " Current extra Interest on Account : " & .Accounts.AcNo
@@ -1339,7 +1339,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                             .VoucherType = VoucherTypesEnum.BDAC
                             If .Amount Then
-                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
+                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDebit, "Cr", "Dr") & "|"
                                 .InsertUpdateRecord(DataUpdateEnum.Insert)
                             End If
                         End If
@@ -1362,7 +1362,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .ChequeDate = .TrnDate
 
                             .Amount = IIf(IsDBNull(.Accounts.AccountMaster.CrInterest), 0, .Accounts.AccountMaster.CrInterest)
-                            .CrDr = TransactionNatureEnum.Cr
+                            .CrDr = TransactionNatureEnum.Credit
                             .TrnType = 21
                             .Particulars = " Interest on Account"
                             .OperatorID = dtAcclosing.Rows(0)("ClosingOperator")
@@ -1376,7 +1376,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .VoucherType = VoucherTypesEnum.BDAC
 
                             If .Amount Then
-                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
+                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDebit, "Cr", "Dr") & "|"
                                 .InsertUpdateRecord(DataUpdateEnum.Insert)
                             End If
 
@@ -1385,7 +1385,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
 
                             .TrnDate = AccountClosingDate
                             .Amount = IIf(IsDBNull(.Accounts.AccountMaster.CrInterest), 0, .Accounts.AccountMaster.CrInterest)
-                            .CrDr = TransactionNatureEnum.Dr
+                            .CrDr = TransactionNatureEnum.Debit
                             .TrnType = 21
                             .Particulars = " Interest on Account : " & .Accounts.AcNo
 
@@ -1399,7 +1399,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                             .VoucherType = VoucherTypesEnum.BDAC
                             If .Amount Then
-                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
+                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDebit, "Cr", "Dr") & "|"
                                 .InsertUpdateRecord(DataUpdateEnum.Insert)
 
 
@@ -1441,7 +1441,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .ChequeNumber = 0
                             .ChequeDate = .TrnDate
                             .Amount = IIf(IsDBNull(.Accounts.AccountMaster.TaxOnCrInt), 0, .Accounts.AccountMaster.TaxOnCrInt)
-                            .CrDr = TransactionNatureEnum.Dr
+                            .CrDr = TransactionNatureEnum.Debit
                             .TrnType = 3
                             .Particulars = " TDS On Credit Interest -Account Close"
                             .OperatorID = dtAcclosing.Rows(0)("ClosingOperator")
@@ -1454,7 +1454,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                             .VoucherType = VoucherTypesEnum.BDAC
                             If .Amount Then
-                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
+                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDebit, "Cr", "Dr") & "|"
                                 .InsertUpdateRecord(DataUpdateEnum.Insert)
                                 ' Keeps the debit entry's number so the TDS master record at 1341
                                 ' can be linked to it.
@@ -1465,7 +1465,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .AcNo = oAccType.TDSPayableGLAccount
                             .TrnDate = AccountClosingDate
                             .Amount = IIf(IsDBNull(.Accounts.AccountMaster.TaxOnCrInt), 0, .Accounts.AccountMaster.TaxOnCrInt)
-                            .CrDr = TransactionNatureEnum.Cr
+                            .CrDr = TransactionNatureEnum.Credit
                             .TrnType = 3
                             .Particulars = " TDS On Credit Interest -Account Close " & Acno
                             .OperatorID = dtAcclosing.Rows(0)("ClosingOperator")
@@ -1478,7 +1478,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             .VoucherTakenFrom = ModuleTypesEnum.RemittanceModule
                             .VoucherType = VoucherTypesEnum.BDAC
                             If .Amount Then
-                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
+                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDebit, "Cr", "Dr") & "|"
                                 .InsertUpdateRecord(DataUpdateEnum.Insert)
                             End If
 
@@ -1520,7 +1520,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                                 .AuthorisationNode = pCloseNodeId
                                 .Amount = dbltot
                                 .Particulars = Trim(drPL("description") & "") & " Pending Charges"
-                                .CrDr = TransactionNatureEnum.Dr
+                                .CrDr = TransactionNatureEnum.Debit
                                 .TrnType = 3
                                 .ChequeNumber = 0
                                 .ChequeDate = .TrnDate
@@ -1531,15 +1531,15 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                                 .SystemGenerated = 1
                                 .TrnProcessType = TransProcessEnum.AccountClosing
                                 .InsertUpdateRecord(DataUpdateEnum.Insert)
-                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
+                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDebit, "Cr", "Dr") & "|"
                                 ' The second leg credits the row's own PL head with the same
                                 ' amount and particulars.
                                 .AcNo = Val(drPL("PLAcNo") & "")
-                                .CrDr = TransactionNatureEnum.Cr
+                                .CrDr = TransactionNatureEnum.Credit
                                 .SystemGenerated = 1
                                 .TrnProcessType = TransProcessEnum.AccountClosing
                                 .InsertUpdateRecord(DataUpdateEnum.Insert)
-                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
+                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDebit, "Cr", "Dr") & "|"
                             End With
                         Next
 
@@ -1553,7 +1553,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                                 .AuthorisationNode = pCloseNodeId
                                 .Amount = dAmount
                                 .Particulars = "Pending Charges"
-                                .CrDr = TransactionNatureEnum.Dr
+                                .CrDr = TransactionNatureEnum.Debit
                                 .TrnType = 3
                                 .ChequeNumber = 0
                                 .ChequeDate = .TrnDate
@@ -1564,13 +1564,13 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                                 .SystemGenerated = 1
                                 .TrnProcessType = TransProcessEnum.AccountClosing
                                 .InsertUpdateRecord(DataUpdateEnum.Insert)
-                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
+                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDebit, "Cr", "Dr") & "|"
                                 .AcNo = oAccType.AccountClosingChargesAccount
-                                .CrDr = TransactionNatureEnum.Cr
+                                .CrDr = TransactionNatureEnum.Credit
                                 .SystemGenerated = 1
                                 .TrnProcessType = TransProcessEnum.AccountClosing
                                 .InsertUpdateRecord(DataUpdateEnum.Insert)
-                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
+                                strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDebit, "Cr", "Dr") & "|"
 
                             End With
                         End If
@@ -1611,26 +1611,26 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                             ' Settlement codes map as 1 CashDr, 2 ClgDr, 3 Dr, 4 CashCr, 5 ClgCr,
                             ' 6 Cr. Any other code leaves CrDr as the previous entry set it.
                             If Val(dtAcclosing.Rows(0)("ClosingCrDr") & "") = 1 Then
-                                .CrDr = TransactionNatureEnum.CashDr
+                                .CrDr = TransactionNatureEnum.CashDebit
                             ElseIf Val(dtAcclosing.Rows(0)("ClosingCrDr") & "") = 2 Then
-                                .CrDr = TransactionNatureEnum.ClgDr
+                                .CrDr = TransactionNatureEnum.ClearingDebit
                             ElseIf Val(dtAcclosing.Rows(0)("ClosingCrDr") & "") = 3 Then
-                                .CrDr = TransactionNatureEnum.Dr
+                                .CrDr = TransactionNatureEnum.Debit
                             ElseIf Val(dtAcclosing.Rows(0)("ClosingCrDr") & "") = 4 Then
-                                .CrDr = TransactionNatureEnum.CashCr
+                                .CrDr = TransactionNatureEnum.CashCredit
                             ElseIf Val(dtAcclosing.Rows(0)("ClosingCrDr") & "") = 5 Then
-                                .CrDr = TransactionNatureEnum.ClgCr
+                                .CrDr = TransactionNatureEnum.ClearingCredit
                             ElseIf Val(dtAcclosing.Rows(0)("ClosingCrDr") & "") = 6 Then
-                                .CrDr = TransactionNatureEnum.Cr
+                                .CrDr = TransactionNatureEnum.Credit
                             End If
                             If Val(dtAcclosing.Rows(0)("IsBCPO") & "") = 1 Then
-                                .CrDr = TransactionNatureEnum.Dr
+                                .CrDr = TransactionNatureEnum.Debit
                             End If
                             ' Cash natures get TrnType 1 and all others 3. A positive TrnType on
                             ' the request overrides this at 1487.
-                            .TrnType = IIf(.CrDr = TransactionNatureEnum.CashCr Or .CrDr = TransactionNatureEnum.CashDr, 1, 3)
+                            .TrnType = IIf(.CrDr = TransactionNatureEnum.CashCredit Or .CrDr = TransactionNatureEnum.CashDebit, 1, 3)
 
-                            If .CrDr = TransactionNatureEnum.Dr OrElse .CrDr = TransactionNatureEnum.CashDr Then
+                            If .CrDr = TransactionNatureEnum.Debit OrElse .CrDr = TransactionNatureEnum.CashDebit Then
 
                                 If IsDBNull(dtAcclosing.Rows(0)("ClosingChequeNo")) OrElse Trim(dtAcclosing.Rows(0)("ClosingChequeNo")) = "" Then
                                     .ChequeNumber = 0
@@ -1694,7 +1694,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                                 End If
                             End If
 
-                            strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDr, "Cr", "Dr") & "|"
+                            strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < TransactionNatureEnum.CashDebit, "Cr", "Dr") & "|"
 
                         End With
 

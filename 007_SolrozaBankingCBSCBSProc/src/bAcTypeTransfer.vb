@@ -475,9 +475,9 @@ Public Class bAcTypeTransfer
                     ' 250 and the new account is debited 250. For +250, the old account is debited
                     ' and the new account is credited, always with Abs(mAmount) as the amount.
                     If mAmount < 0 Then
-                        .CrDr = TransactionNatureEnum.CreditTransaction
+                        .CrDr = TransactionNatureEnum.Credit
                     Else
-                        .CrDr = TransactionNatureEnum.DebitTransaction
+                        .CrDr = TransactionNatureEnum.Debit
                     End If
                     .DenominationFlag = 0
                     .DepositNumber = 0
@@ -522,9 +522,9 @@ Public Class bAcTypeTransfer
                     .Amount = System.Math.Abs(mAmount)
                     .BranchCode = mvarBranchCode
                     If mAmount < 0 Then
-                        .CrDr = TransactionNatureEnum.DebitTransaction
+                        .CrDr = TransactionNatureEnum.Debit
                     Else
-                        .CrDr = TransactionNatureEnum.CreditTransaction
+                        .CrDr = TransactionNatureEnum.Credit
                     End If
                     .DenominationFlag = 0
                     .DepositNumber = 0

@@ -463,9 +463,9 @@ Public Class bBankWiseCheques
                         .AcNo = GLAc1
                         .BranchCode = lgServiceBr
                         If crTrnAmount < 0 Then
-                            .CrDr = TransactionNatureEnum.tnDebit
+                            .CrDr = TransactionNatureEnum.Debit
                         Else
-                            .CrDr = TransactionNatureEnum.tnCredit
+                            .CrDr = TransactionNatureEnum.Credit
                         End If
                         .Amount = Math.Abs(crTrnAmount)
                         .TrnType = TransactionModeEnum.tmTransfer
@@ -486,9 +486,9 @@ Public Class bBankWiseCheques
                         .AcNo = GLAc2
 
                         If crTrnAmount < 0 Then
-                            .CrDr = TransactionNatureEnum.tnCredit
+                            .CrDr = TransactionNatureEnum.Credit
                         Else
-                            .CrDr = TransactionNatureEnum.tnDebit
+                            .CrDr = TransactionNatureEnum.Debit
                         End If
                         .TrnProcessType = TransProcessEnum.tpClearing
                         .InsertUpdateRecord(DataUpdateEnum.Insert)

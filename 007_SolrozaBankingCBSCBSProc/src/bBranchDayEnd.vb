@@ -516,9 +516,9 @@ Public Class bBranchDayEnd
                 ' 1500. pAmount -200 credits the PL account 200 and debits pdblHOGLAc 200. A zero
                 ' balance takes the credit path and posts two legs of 0.
                 If pAmount > 0 Then
-                    .CrDr = TransactionNatureEnum.DebitCash
+                    .CrDr = TransactionNatureEnum.CashDebit
                 Else
-                    .CrDr = TransactionNatureEnum.CreditCash
+                    .CrDr = TransactionNatureEnum.CashCredit
                 End If
                 .Particulars = "PL Init Year End"
                 .OperatorID = pOpr
@@ -540,10 +540,10 @@ Public Class bBranchDayEnd
                 ' Particulars and CrDr change. Amount is set again to the same value.
                 .Amount = Abs(pAmount)
                 .Particulars = "PL Init Year End Voucher Against A/c# " & pdblPLAcno
-                If .CrDr = TransactionNatureEnum.CreditCash Then
-                    .CrDr = TransactionNatureEnum.DebitCash
+                If .CrDr = TransactionNatureEnum.CashCredit Then
+                    .CrDr = TransactionNatureEnum.CashDebit
                 Else
-                    .CrDr = TransactionNatureEnum.CreditCash
+                    .CrDr = TransactionNatureEnum.CashCredit
                 End If
                 .InsertUpdateRecord(DataUpdateEnum.Insert)
             End With
@@ -568,9 +568,9 @@ Public Class bBranchDayEnd
                 ' FriTransIndicator is 1 and SystemGenerated is not set. The contra leg keeps the
                 ' "Draft GL Init Year End" particulars.
                 If pAmount > 0 Then
-                    .CrDr = TransactionNatureEnum.DebitCash
+                    .CrDr = TransactionNatureEnum.CashDebit
                 Else
-                    .CrDr = TransactionNatureEnum.CreditCash
+                    .CrDr = TransactionNatureEnum.CashCredit
                 End If
                 .Particulars = "Draft GL Init Year End"
                 .OperatorID = pOpr
@@ -585,10 +585,10 @@ Public Class bBranchDayEnd
                 .InsertUpdateRecord(DataUpdateEnum.Insert)
                 .AcNo = pdblHOGLAc
                 .Amount = Abs(pAmount)
-                If .CrDr = TransactionNatureEnum.CreditCash Then
-                    .CrDr = TransactionNatureEnum.DebitCash
+                If .CrDr = TransactionNatureEnum.CashCredit Then
+                    .CrDr = TransactionNatureEnum.CashDebit
                 Else
-                    .CrDr = TransactionNatureEnum.CreditCash
+                    .CrDr = TransactionNatureEnum.CashCredit
                 End If
                 .InsertUpdateRecord(DataUpdateEnum.Insert)
             End With

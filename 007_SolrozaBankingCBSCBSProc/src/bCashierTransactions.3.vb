@@ -230,9 +230,9 @@ TranEntry:
 			Dim objDior As Short
 			objDior = OptionId
 			If objDior = eReceiptPayment.MivinixCashCharges Then
-				If mvarCrDr = TransactionNatureEnum.Clearing_Credit Then
+				If mvarCrDr = TransactionNatureEnum.ClearingCredit Then
 					OptionId = eReceiptPayment.AcToAcReceipt
-				ElseIf mvarCrDr = TransactionNatureEnum.Cash_Debit Then
+				ElseIf mvarCrDr = TransactionNatureEnum.CashDebit Then
 					OptionId = eReceiptPayment.AcToAcPayment
 				End If
 			End If
@@ -345,7 +345,7 @@ TranEntry:
 				' mvarToCashierNo is cleared first, so the nested call does not post a third leg.
 				If UpdateMode = DataUpdateEnum.Insert Then
 					If mvarToCashierNo > 0 Then
-						If (OptionId = eReceiptPayment.IntraTellerPayment And CrDr = TransactionNatureEnum.Cash_Debit) Or (OptionId = eReceiptPayment.IntraTellerReceipt And CrDr = TransactionNatureEnum.Clearing_Credit) Then
+						If (OptionId = eReceiptPayment.IntraTellerPayment And CrDr = TransactionNatureEnum.CashDebit) Or (OptionId = eReceiptPayment.IntraTellerReceipt And CrDr = TransactionNatureEnum.ClearingCredit) Then
 							If GetTellerGLAcno(mvarToCashierNo, lToAcno, strCurrCode, blnIsHoCash) Then
 								' If the other teller has no GL account, the second leg is skipped
 								' and only the first leg stays posted.
@@ -356,13 +356,13 @@ TranEntry:
 								TempToCashierNo = mvarCashierNumber
 								mvarCashierNumber = mvarToCashierNo
 								mvarToCashierNo = 0
-								If OptionId = eReceiptPayment.IntraTellerPayment And CrDr = TransactionNatureEnum.Cash_Debit Then
-									CrDr = TransactionNatureEnum.Clearing_Credit
+								If OptionId = eReceiptPayment.IntraTellerPayment And CrDr = TransactionNatureEnum.CashDebit Then
+									CrDr = TransactionNatureEnum.ClearingCredit
 									OptionId = eReceiptPayment.IntraTellerReceipt
 									OrgOptionId = eReceiptPayment.IntraTellerPayment
-								ElseIf OptionId = eReceiptPayment.IntraTellerReceipt And CrDr = TransactionNatureEnum.Clearing_Credit Then
+								ElseIf OptionId = eReceiptPayment.IntraTellerReceipt And CrDr = TransactionNatureEnum.ClearingCredit Then
 									OptionId = eReceiptPayment.IntraTellerPayment
-									CrDr = TransactionNatureEnum.Cash_Debit
+									CrDr = TransactionNatureEnum.CashDebit
 								End If
 								If MyDailyTrn Is Nothing Then MyDailyTrn = New bDailyTransactions
 								MyDailyTrn.ScrollID = lScrollID
@@ -437,12 +437,12 @@ CashDepoEntry:
 					' nMulti is the sign applied to every note and coin count: 1 adds the counted
 					' notes to the drawer, -1 takes them out. If no branch below matches, it stays
 					' 0 and the denominations are left unchanged.
-					If mvarCrDr = TransactionNatureEnum.Clearing_Credit Or ((mvarOptionID = eReceiptPayment.AcToAcReceipt Or mvarOptionID = eReceiptPayment.LoanRecovery) And mvarCrDr = TransactionNatureEnum.NotDefined) _
+					If mvarCrDr = TransactionNatureEnum.ClearingCredit Or ((mvarOptionID = eReceiptPayment.AcToAcReceipt Or mvarOptionID = eReceiptPayment.LoanRecovery) And mvarCrDr = TransactionNatureEnum.NotDefined) _
 					Or mvarOptionID = eReceiptPayment.AckPayment Or mvarOptionID = eReceiptPayment.DiscAddDDReceipt Or mvarOptionID = eReceiptPayment.IntraTellerReversalTeller1 Or mvarOptionID = eReceiptPayment.ClgReceiptOld Or mvarOptionID = eReceiptPayment.DiscAddAcReceipt Then
 
 						nMulti = 1
 
-					ElseIf mvarCrDr = TransactionNatureEnum.Cash_Debit Or ((mvarOptionID = eReceiptPayment.AcToAcPayment Or mvarOptionID = eReceiptPayment.LoanDisbur) And mvarCrDr = TransactionNatureEnum.NotDefined) _
+					ElseIf mvarCrDr = TransactionNatureEnum.CashDebit Or ((mvarOptionID = eReceiptPayment.AcToAcPayment Or mvarOptionID = eReceiptPayment.LoanDisbur) And mvarCrDr = TransactionNatureEnum.NotDefined) _
 					 Or mvarOptionID = eReceiptPayment.AckReceipt Or mvarOptionID = eReceiptPayment.IntraTellerReversalTeller2 Then
 
 						nMulti = -1
@@ -463,7 +463,7 @@ CashDepoEntry:
 					' totals here. The general credit and debit block below skips this option, so
 					' it is not added back.
 					If mvarOptionID = eReceiptPayment.DiscAddCashReceipt And blnReject = False And blnPass = False Then
-						If mvarCrDr = TransactionNatureEnum.Clearing_Credit Then
+						If mvarCrDr = TransactionNatureEnum.ClearingCredit Then
 							nMulti = -1
 							.Receipt = .Receipt - 1
 							.Credit = .Credit - Amount
@@ -475,10 +475,10 @@ CashDepoEntry:
 					End If
 
 					If mvarOptionID = eReceiptPayment.MivinixCashCharges And blnReject = False And blnPass = False Then
-						If mvarCrDr = TransactionNatureEnum.Clearing_Credit Or mvarCrDr = TransactionNatureEnum.Lien_Credit Then
+						If mvarCrDr = TransactionNatureEnum.ClearingCredit Or mvarCrDr = TransactionNatureEnum.Lien_Credit Then
 							nMulti = 1
 
-						ElseIf mvarCrDr = TransactionNatureEnum.Cash_Debit Or mvarCrDr = TransactionNatureEnum.Lien_Debit Then
+						ElseIf mvarCrDr = TransactionNatureEnum.CashDebit Or mvarCrDr = TransactionNatureEnum.Lien_Debit Then
 							nMulti = -1
 
 						End If
@@ -522,10 +522,10 @@ CashDepoEntry:
 						' Pass of an account-to-account payment still counts toward the totals,
 						' while other passes and all rejections do not add here.
 						If blnReject = False And (blnPass = False Or (blnPass And mvarOptionID = eReceiptPayment.AcToAcPayment)) Then
-							If mvarCrDr = TransactionNatureEnum.Clearing_Credit Or nMulti = 1 Then
+							If mvarCrDr = TransactionNatureEnum.ClearingCredit Or nMulti = 1 Then
 								.Credit = .Credit + Amount
 								.Receipt = .Receipt + 1
-							ElseIf mvarCrDr = TransactionNatureEnum.Cash_Debit Or nMulti = -1 Then
+							ElseIf mvarCrDr = TransactionNatureEnum.CashDebit Or nMulti = -1 Then
 								.Debit = .Debit + Amount
 								.Payment = .Payment + 1
 							End If

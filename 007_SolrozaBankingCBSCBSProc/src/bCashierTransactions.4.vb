@@ -79,7 +79,7 @@ Partial Public Class bCashierTransactions
                             With MyDailyTrn
                                 .AuthorisationNode = EntryNode
                                 .AcNo = MyDailyTrn.MySplTrnObj.CorrAcNo
-                                .CrDr = TransactionNatureEnum.Cr
+                                .CrDr = TransactionNatureEnum.Credit
                                 .Particulars = "Franking Charges for:" & AcNo
                                 .Amount = MyDailyTrn.MySplTrnObj.MOFAmount
                                 .TrnDate = mvarTrnDate
@@ -119,7 +119,7 @@ Partial Public Class bCashierTransactions
                                 If PLAcno > 0 Then
                                     MyDailyTrn.Particulars = str
                                     blnRetFlag = MyDailyTrn.GeneratePointerCommEntry(PLAcno, mvarBranchCode, mvarTrnDate, _
-                                                                                        TransactionNatureEnum.Cr, TransactionTypeEnum.CASH, _
+                                                                                        TransactionNatureEnum.Credit, TransactionTypeEnum.CASH, _
                                                                                         currAmount, intScrollID, intBatchNo, mvarEntryNode, _
                                                                                         mvarCashierID, mvarCurrencyCode, _
                                                                                         VoucherTypesEnum.CASH, ModuleTypesEnum.CASHIERMODULE)
@@ -149,7 +149,7 @@ Partial Public Class bCashierTransactions
                                 If TellerGlAcno > 0 And blnVchReqd Then
                                     MyDailyTrn.Particulars = str
                                     blnRetFlag = MyDailyTrn.GenerateTellerAcEntry(mvarBranchCode, mvarTrnDate, _
-                                    TellerGlAcno, TransactionNatureEnum.Dr, mvarAmount, intScrollID, intBatchNo, mvarEntryNode, mvarCashierID, intDailyAuto, mvarCashierNumber, 0)
+                                    TellerGlAcno, TransactionNatureEnum.Debit, mvarAmount, intScrollID, intBatchNo, mvarEntryNode, mvarCashierID, intDailyAuto, mvarCashierNumber, 0)
                                 End If
                             End If
                         End If
@@ -253,7 +253,7 @@ Partial Public Class bCashierTransactions
                                 If TellerGlAcno > 0 And blnVchReqd Then
                                     MyDailyTrn.Particulars = str
                                     blnRetFlag = MyDailyTrn.GenerateTellerAcEntry(mvarBranchCode, mvarTrnDate, _
-                                    TellerGlAcno, TransactionNatureEnum.Cr, mvarAmount, intScrollID, intBatchNo, mvarEntryNode, mvarCashierID, intDailyAuto, mvarCashierNumber, 0)
+                                    TellerGlAcno, TransactionNatureEnum.Credit, mvarAmount, intScrollID, intBatchNo, mvarEntryNode, mvarCashierID, intDailyAuto, mvarCashierNumber, 0)
                                 End If
                             End If
                         End If
@@ -313,7 +313,7 @@ Partial Public Class bCashierTransactions
                                 ' CrDr is reset only when the option and direction match: 12 with
                                 ' Dr becomes TrCr, and 13 with Cr becomes TrDr. Any other
                                 ' combination keeps the CrDr value already on MyDailyTrn.
-                                If OptionId = 12 And CrDr = TransactionNatureEnum.Dr Then
+                                If OptionId = 12 And CrDr = TransactionNatureEnum.Debit Then
                                     Dim toCashierName As String
                                     ' A zero mvarToCashierNo falls back to TempToCashierNo, both
                                     ' for the name lookup and for the particulars.
@@ -321,7 +321,7 @@ Partial Public Class bCashierTransactions
                                     .Particulars = "Payment To Cashier No : " & IIf(mvarToCashierNo = 0, TempToCashierNo, mvarToCashierNo) & " : " & toCashierName
                                     .CrDr = TransactionNatureEnum.TrCr
                                 End If
-                                If OptionId = 13 And CrDr = TransactionNatureEnum.Cr Then
+                                If OptionId = 13 And CrDr = TransactionNatureEnum.Credit Then
                                     Dim toCashierName As String
                                     toCashierName = gUserName(IIf(mvarToCashierNo = 0, TempToCashierNo, mvarToCashierNo), True)
                                     .Particulars = "Receipt From Cashier No : " & IIf(mvarToCashierNo = 0, TempToCashierNo, mvarToCashierNo) & " : " & toCashierName
@@ -529,7 +529,7 @@ Partial Public Class bCashierTransactions
                             .Amount = objMultipleCash.Item(i).MAmount
                             .TrnType = TransactionTypeEnum.RECEIPT_THROUGH_CASH_INSTRUMENT
                             .Particulars = objMultipleCash.Item(i).MParticulars
-                            .CrDr = TransactionNatureEnum.Cr
+                            .CrDr = TransactionNatureEnum.Credit
                             .CurrencyCode = CurrencyCode
                             If gBaseType(MyDailyTrn.AcNo) = 5 Then 'CDAccount
                                 .VoucherType = VoucherTypesEnum.MATURED_DEPOSIT_COLLECTION
@@ -659,9 +659,9 @@ Partial Public Class bCashierTransactions
                             .AcNo = NostroGLAcno
                             .BranchCode = mvarBranchCode
                             .TrnDate = mvarTrnDate
-                            .CrDr = TransactionNatureEnum.Cr
+                            .CrDr = TransactionNatureEnum.Credit
                             ' Imprest (14) credits the Nostro GL, and refill (15) debits it.
-                            If OptionId = 15 Then .CrDr = TransactionNatureEnum.Dr
+                            If OptionId = 15 Then .CrDr = TransactionNatureEnum.Debit
                             .TrnType = TransactionTypeEnum.CASH
                             .Amount = mvarAmount
                             .VoucherType = VoucherTypesEnum.CASH
@@ -804,8 +804,8 @@ Partial Public Class bCashierTransactions
                                     ' refill. It is passed scroll 0 and cashier number 0, and is
                                     ' generated only when not diverted.
                                     blnRetFlag = .GenerateTellerAcEntry(mvarBranchCode, mvarTrnDate, _
-                                                                        TellerGlAcno, IIf(OptionId = 14, TransactionNatureEnum.Dr, _
-                                                                                          TransactionNatureEnum.Cr), _
+                                                                        TellerGlAcno, IIf(OptionId = 14, TransactionNatureEnum.Debit, _
+                                                                                          TransactionNatureEnum.Credit), _
                                                                         mvarAmount, 0, intBatchNo, mvarEntryNode, mvarCashierID, intDailyAuto, 0, 0)
                                     If Not blnRetFlag Then
                                         ErrorStr = ErrorStr & "Error Generating Teller Voucher|"
@@ -883,9 +883,9 @@ Partial Public Class bCashierTransactions
                         ' The auction GL is credited when money leaves the vault (18) and debited
                         ' when it goes in (19).
                         If OptionId = 18 Then 'money out of vault
-                            .CrDr = TransactionNatureEnum.Cr
+                            .CrDr = TransactionNatureEnum.Credit
                         ElseIf OptionId = 19 Then 'money put in vault
-                            .CrDr = TransactionNatureEnum.Dr
+                            .CrDr = TransactionNatureEnum.Debit
                         End If
                         .TrnType = TransactionTypeEnum.CASH
                         .Amount = mvarAmount
@@ -940,7 +940,7 @@ Partial Public Class bCashierTransactions
 
                             'generate teller gl a/c entry
                             blnRetFlag = .GenerateTellerAcEntry(mvarBranchCode, mvarTrnDate, _
-                                                                TellerGlAcno, IIf(OptionId = 14, TransactionNatureEnum.Dr, TransactionNatureEnum.Cr), mvarAmount, _
+                                                                TellerGlAcno, IIf(OptionId = 14, TransactionNatureEnum.Debit, TransactionNatureEnum.Credit), mvarAmount, _
                                                                 0, intBatchNo, mvarEntryNode, mvarCashierID, intDailyAuto, 0, 0)
                             If Not blnRetFlag Then
                                 ErrorStr = ErrorStr & "Error Generating Teller Voucher|"

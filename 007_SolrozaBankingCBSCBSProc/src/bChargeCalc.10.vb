@@ -153,7 +153,7 @@ Partial Public Class bChargeCalc
                                       EnumClass.TransactionNatureEnum.Debit, lChgVoucher, drMain.Item("Acno"), _
                                       eTrnType.ChargeTrn, _
                                       vPLAcBrCode, vCrTrn, lTransCount, mScrollNo, lDTAuto, mServiceTaxNote, mServiceTaxApplAmount) Then
-                                Call AddRecToIncomeLekage(1, vPLAcBrCode, ApplyDate, CInt(lDTAuto), CLng(Val(drMain.Item("AcNo") & "")), CLng(Val(drMain.Item("PLAcNo") & "")), TransactionNatureEnum.DebitNature, lChgVoucher, drMain.Item("ChargesNo"), drMain.Item("PatternNo"), drMain.Item("SubPatternNo"), drMain.Item("FinalApplChg"), drMain.Item("FinalApplChg"), drMain.Item("FinalApplChg"), 0)
+                                Call AddRecToIncomeLekage(1, vPLAcBrCode, ApplyDate, CInt(lDTAuto), CLng(Val(drMain.Item("AcNo") & "")), CLng(Val(drMain.Item("PLAcNo") & "")), TransactionNatureEnum.Debit, lChgVoucher, drMain.Item("ChargesNo"), drMain.Item("PatternNo"), drMain.Item("SubPatternNo"), drMain.Item("FinalApplChg"), drMain.Item("FinalApplChg"), drMain.Item("FinalApplChg"), 0)
                                 If Not pGenerateSingleVoucherForPL Then
                                     If drMain.Item("PLAcNo") > 0 Then
                                         lChgVoucher = "Cr PL for chg.type " & drMain.Item("ChargeDesc") & " For A/c " & drMain.Item("ACNo")
@@ -202,7 +202,7 @@ Partial Public Class bChargeCalc
                                           EnumClass.TransactionNatureEnum.Debit, lChgVoucher, drMain.Item("Acno"), _
                                           eTrnType.ChargeTrn, _
                                           vPLAcBrCode, vCrTrn, lTransCount, mScrollNo, lDTAuto, mServiceTaxNote, mServiceTaxApplAmount) Then
-                                Call AddRecToIncomeLekage(1, vPLAcBrCode, ApplyDate, CInt(lDTAuto), CLng(Val(drMain.Item("AcNo") & "")), CLng(Val(drMain.Item("PLAcNo") & "")), TransactionNatureEnum.DebitNature, lChgVoucher, drMain.Item("ChargesNo"), drMain.Item("PatternNo"), drMain.Item("SubPatternNo"), lAmtSchd, drMain.Item("FinalApplChg"), lAmtSchd, 0)
+                                Call AddRecToIncomeLekage(1, vPLAcBrCode, ApplyDate, CInt(lDTAuto), CLng(Val(drMain.Item("AcNo") & "")), CLng(Val(drMain.Item("PLAcNo") & "")), TransactionNatureEnum.Debit, lChgVoucher, drMain.Item("ChargesNo"), drMain.Item("PatternNo"), drMain.Item("SubPatternNo"), lAmtSchd, drMain.Item("FinalApplChg"), lAmtSchd, 0)
                                 If Not pGenerateSingleVoucherForPL Then
                                     If drMain.Item("PLAcNo") > 0 Then
                                         lChgVoucher = "Cr PL for chg.type " & drMain.Item("ChargeDesc") & " For A/c " & drMain.Item("ACNo")
@@ -242,7 +242,7 @@ Partial Public Class bChargeCalc
                                       EnumClass.TransactionNatureEnum.Debit, lChgVoucher, drMain.Item("Acno"), _
                                       eTrnType.ChargeTrn, _
                                       vPLAcBrCode, vCrTrn, lTransCount, mScrollNo, lDTAuto, mServiceTaxNote, mServiceTaxApplAmount) Then
-                            Call AddRecToIncomeLekage(1, vPLAcBrCode, ApplyDate, CInt(lDTAuto), CLng(Val(drMain.Item("AcNo") & "")), CLng(Val(drMain.Item("PLAcNo") & "")), TransactionNatureEnum.DebitNature, lChgVoucher, drMain.Item("ChargesNo"), drMain.Item("PatternNo"), drMain.Item("SubPatternNo"), drMain.Item("FinalApplChg"), drMain.Item("FinalApplChg"), drMain.Item("FinalApplChg"), 0)
+                            Call AddRecToIncomeLekage(1, vPLAcBrCode, ApplyDate, CInt(lDTAuto), CLng(Val(drMain.Item("AcNo") & "")), CLng(Val(drMain.Item("PLAcNo") & "")), TransactionNatureEnum.Debit, lChgVoucher, drMain.Item("ChargesNo"), drMain.Item("PatternNo"), drMain.Item("SubPatternNo"), drMain.Item("FinalApplChg"), drMain.Item("FinalApplChg"), drMain.Item("FinalApplChg"), 0)
                             If Not pGenerateSingleVoucherForPL Then
                                 If drMain.Item("PLAcNo") > 0 Then
                                     lChgVoucher = "Cr PL for chg.type " & drMain.Item("ChargeDesc") & " For A/c " & drMain.Item("ACNo")

@@ -1441,7 +1441,7 @@ Public Class bChequeBookStockTrnHO
 				trnData = New bDailyTransactions
 				With trnData
 					.AcNo = lgPLAcno
-					.CrDr = iBizEnums.EnumClass.TransactionNatureEnum.Cr_Renamed
+					.CrDr = iBizEnums.EnumClass.TransactionNatureEnum.Credit
 					.Amount = crChgAmt
 					.TrnType = 15
 					.BranchCode = lgBranchId
@@ -1464,7 +1464,7 @@ Public Class bChequeBookStockTrnHO
 					' other fields set above carry over unchanged.
 					.TrnAuto = 0
 					.AcNo = dblAcNo
-					.CrDr = iBizEnums.EnumClass.TransactionNatureEnum.Dr_Renamed
+					.CrDr = iBizEnums.EnumClass.TransactionNatureEnum.Debit
 					.TrnProcessType = iBizEnums.EnumClass.TransProcessEnum.SchedulerProcess
 					.Particulars = "Cheque Book Issue Charges"
 					.InsertUpdateRecord(iBizEnums.EnumClass.DataUpdateEnum.Insert)

@@ -54,7 +54,7 @@ Partial Public Class bClearingTransactions
                     lgAcNo = .AcNo
                     .VoucherType = Me.VoucherType
                     .VoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.ClearingModule
-                    .TrnType = Enums.EnumClass.TransactionTypesEnum.ClearingTransaction
+                    .TrnType = Enums.EnumClass.TransactionTypesEnum.Clearing
                     .CrDr = Enums.EnumClass.TransactionNatureEnum.Credit 'CrDr used to invert Dr to Cr
                     .Particulars = "Booking Clg Return Chgs,Clg Type:" & GetClearingTypeDescr(Me.ClgType)
                     .OperatorID = Me.OperatorID
@@ -154,7 +154,7 @@ Partial Public Class bClearingTransactions
                 .VoucherType = VoucherTypesEnum.Payment
                 .VoucherTakenFrom = ModuleTypesEnum.ClearingModule
                 .TrnType = TransactionTypesEnum.GeneralLedgerTrn
-                .CrDr = TransactionNatureEnum.GLCr
+                .CrDr = TransactionNatureEnum.GLCredit
                 .Particulars = "Booking Clg Return, GL Entry"
                 .OperatorID = Me.OperatorID
                 .Supervisor = Me.Supervisor
@@ -204,7 +204,7 @@ Partial Public Class bClearingTransactions
             .Amount = crTotalRtnChgAmt
             .VoucherType = VoucherTypesEnum.Payment
             .VoucherTakenFrom = ModuleTypesEnum.ClearingModule
-            .TrnType = Enums.EnumClass.TransactionTypesEnum.ClearingTransaction
+            .TrnType = Enums.EnumClass.TransactionTypesEnum.Clearing
             .CrDr = TransactionNatureEnum.PLCr
             .Particulars = "Clearing Cheque Return Charges"
             .OperatorID = Me.OperatorID

@@ -466,8 +466,8 @@ Public Class bClientShareTrans
                     ' example, 1851.75 + 9.26 gives a debit of 1861.01 against credits of 1851.75
                     ' and 9.26.
                     .Amount = intSharePurchase + intBrokerageAmount
-                    .CrDr = Enums.EnumClass.TransactionNatureEnum.DebitTransaction
-                    .TrnType = Enums.EnumClass.TransactionTypesEnum.ClearingTransaction
+                    .CrDr = Enums.EnumClass.TransactionNatureEnum.Debit
+                    .TrnType = Enums.EnumClass.TransactionTypesEnum.Clearing
                     .VoucherType = Enums.EnumClass.VoucherTypesEnum.VoucherPayment
                     .VoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.Investment
                     .OperatorID = 1
@@ -514,7 +514,7 @@ Public Class bClientShareTrans
                     .AcNo = intParkingGLAcno
                     .CurrencyCode = objAcc.CurrencyCode
                     .Amount = intSharePurchase
-                    .CrDr = Enums.EnumClass.TransactionNatureEnum.CreditTransaction
+                    .CrDr = Enums.EnumClass.TransactionNatureEnum.Credit
                     .VoucherType = Enums.EnumClass.VoucherTypesEnum.VoucherPayment
                     .Particulars = "Trading Account : " & pPartyAcno & ",Share script purchase : " & pScript & " Qty " & pQty & " Rate " & pRate.ToString("0.00")
                     .ServiceTaxVoucherInfo = ""
@@ -542,7 +542,7 @@ Public Class bClientShareTrans
                         .TrnAuto = 0
                         .AcNo = intBrokeragePLAcno
                         .Amount = intBrokerageAmount
-                        .CrDr = Enums.EnumClass.TransactionNatureEnum.CreditTransaction
+                        .CrDr = Enums.EnumClass.TransactionNatureEnum.Credit
                         .VoucherType = Enums.EnumClass.VoucherTypesEnum.VoucherPayment
                         .Particulars = "Buy Brokerage " & pPartyAcno & ",Share script purchase : " & pScript & " Qty " & pQty & " Rate " & pRate.ToString("0.00")
                         .ServiceTaxVoucherInfo = ""
@@ -638,8 +638,8 @@ Public Class bClientShareTrans
                     .CurrencyCode = objAcc.CurrencyCode
                     .TrnDate = gWorkingDateOfHO
                     .Amount = intSharePurchase + intBrokerageAmount
-                    .CrDr = Enums.EnumClass.TransactionNatureEnum.CreditTransaction
-                    .TrnType = Enums.EnumClass.TransactionTypesEnum.ClearingTransaction
+                    .CrDr = Enums.EnumClass.TransactionNatureEnum.Credit
+                    .TrnType = Enums.EnumClass.TransactionTypesEnum.Clearing
                     .VoucherType = Enums.EnumClass.VoucherTypesEnum.VoucherPayment
                     .VoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.Investment
                     .OperatorID = 1
@@ -680,7 +680,7 @@ Public Class bClientShareTrans
                     .AcNo = intParkingGLAcno
                     .Amount = intSharePurchase
                     .CurrencyCode = objAcc.CurrencyCode
-                    .CrDr = Enums.EnumClass.TransactionNatureEnum.DebitTransaction
+                    .CrDr = Enums.EnumClass.TransactionNatureEnum.Debit
                     .VoucherType = Enums.EnumClass.VoucherTypesEnum.VoucherPayment
                     .Particulars = "Trading Account : " & pPartyAcno & ",Share script purchase : " & pScript & " Qty " & pQty & " Rate " & pRate.ToString("0.00")
                     .ServiceTaxVoucherInfo = ""
@@ -707,7 +707,7 @@ Public Class bClientShareTrans
                         .TrnAuto = 0
                         .AcNo = intBrokeragePLAcno
                         .Amount = intBrokerageAmount
-                        .CrDr = Enums.EnumClass.TransactionNatureEnum.CreditTransaction
+                        .CrDr = Enums.EnumClass.TransactionNatureEnum.Credit
                         .VoucherType = Enums.EnumClass.VoucherTypesEnum.VoucherPayment
                         .Particulars = "Buy Brokerage " & pPartyAcno & ",Share script purchase : " & pScript & " Qty " & pQty & " Rate " & pRate.ToString("0.00")
                         .ServiceTaxVoucherInfo = ""

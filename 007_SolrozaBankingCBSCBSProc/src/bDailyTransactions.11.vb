@@ -57,7 +57,7 @@ Partial Public Class bDailyTransactions
                End If
 
                '- Pay Order Refund Transaction Flow
-               If CrDr = TransactionNatureEnum.TrnNatureCashDebit Then
+               If CrDr = TransactionNatureEnum.CashDebit Then
                    OBJRemitBrParam = New bRemitBrParameters
 
                    'Check Maximum Allowed Amt for Cash Withdraw
@@ -82,8 +82,8 @@ Partial Public Class bDailyTransactions
                    ' And binds tighter than Or, so this reads as Cash process Or (Payment process
                    ' And pay-order sale voucher And clearing debit). Any other pay-order payment
                    ' skips the instrument status check.
-                   If TrnProcessType = TransProcessEnum.ProcTransCash Or TrnProcessType = TransProcessEnum.ProcTransPayment And VoucherTakenFrom = ModuleTypesEnum.PayOrderSale And CrDr = TransactionNatureEnum.TrnNatureClearingDebit Then
-                       If TrnProcessType = TransProcessEnum.ProcTransPayment And VoucherTakenFrom = ModuleTypesEnum.PayOrderSale And CrDr = TransactionNatureEnum.TrnNatureClearingDebit Then
+                   If TrnProcessType = TransProcessEnum.ProcTransCash Or TrnProcessType = TransProcessEnum.ProcTransPayment And VoucherTakenFrom = ModuleTypesEnum.PayOrderSale And CrDr = TransactionNatureEnum.ClearingDebit Then
+                       If TrnProcessType = TransProcessEnum.ProcTransPayment And VoucherTakenFrom = ModuleTypesEnum.PayOrderSale And CrDr = TransactionNatureEnum.ClearingDebit Then
                            ' An issued pay order with no paid supervisor is accepted without
                            ' IsValidInstrument. Only other statuses go through the instrument
                            ' check.
@@ -108,7 +108,7 @@ Partial Public Class bDailyTransactions
                End If
 
                ' Crossing type is checked only for cash withdrawals in the Cash process.
-               If TrnProcessType = TransProcessEnum.ProcTransCash And CrDr = TransactionNatureEnum.TrnNatureCashDebit Then
+               If TrnProcessType = TransProcessEnum.ProcTransCash And CrDr = TransactionNatureEnum.CashDebit Then
                    If Not IsValidPOCrossingType() Then
                        IsValidPayOrderPayment = False
                    End If
@@ -189,7 +189,7 @@ EndIsValidForOthPay:
            Try
                ' Only cash or transfer credits for insurance sales are recorded. Other
                ' transactions return False.
-               If mvarVoucherType = VoucherTypesEnum.SellInsurance And (mvarCrDr = TransactionNatureEnum.TrnNatureCashCredit Or mvarCrDr = TransactionNatureEnum.TrnNatureTransferCredit) Then
+               If mvarVoucherType = VoucherTypesEnum.SellInsurance And (mvarCrDr = TransactionNatureEnum.CashCredit Or mvarCrDr = TransactionNatureEnum.TrnNatureTransferCredit) Then
                    If TrnProcessType = TransProcessEnum.ProcTransCash Or TrnProcessType = TransProcessEnum.ProcTransClearing Or TrnProcessType = TransProcessEnum.ProcTransTransfer Then
                        With ThirdPartyProdTrn
                            ' Keys come from this transaction so the product record matches it.
@@ -356,11 +356,11 @@ EndIsValidForOthPay:
            Try
                mToken = TokenID
 
-               If CrDr = TransactionNatureEnum.TrnNatureCashDebit Then
+               If CrDr = TransactionNatureEnum.CashDebit Then
                    ' And binds before Or, so this holds only in the Payment process, for either
                    ' add or update. The supervisor is passed when set, otherwise the operator.
                    If UpdateMode = DataUpdateEnum.Insert And TrnProcessType = TransProcessEnum.ProcTransPayment Or UpdateMode = DataUpdateEnum.Update And TrnProcessType = TransProcessEnum.ProcTransPayment Then ''--for TOD Generation
-                       CheckAndGenerateTODEntry(True, mvarAuto, mvarBranchCode, mvarTrnDate, mvarAcNo, TransactionNatureEnum.TrnNatureCashDebit, mvarAmount, IIf(mvarSupervisor = 0, mvarOperator, mvarSupervisor), mvarEntryNode, ErrMsg) '**TOD 
+                       CheckAndGenerateTODEntry(True, mvarAuto, mvarBranchCode, mvarTrnDate, mvarAcNo, TransactionNatureEnum.CashDebit, mvarAmount, IIf(mvarSupervisor = 0, mvarOperator, mvarSupervisor), mvarEntryNode, ErrMsg) '**TOD 
                    End If
 
                    ' Cheque details are updated in the Payment process or whenever posting
@@ -392,7 +392,7 @@ EndIsValidForOthPay:
            Try
                Dim ret As Boolean
                ' Only clearing credits are saved here. Every other nature returns at once.
-               If CrDr <> TransactionNatureEnum.TrnNatureClearingCredit Then
+               If CrDr <> TransactionNatureEnum.ClearingCredit Then
                    Exit Sub
                End If
 
@@ -426,7 +426,7 @@ EndIsValidForOthPay:
            Dim ret As Boolean
            Dim ErrMsg As String = ""
            Try
-               If CrDr <> TransactionNatureEnum.TrnNatureClearingDebit Then
+               If CrDr <> TransactionNatureEnum.ClearingDebit Then
                    Exit Sub
                End If
 
@@ -465,7 +465,7 @@ EndIsValidForOthPay:
                ' Same rule as for cash debits: overdraft generation runs only in the Payment
                ' process, on add or update.
                If UpdateMode = DataUpdateEnum.Insert And TrnProcessType = TransProcessEnum.ProcTransPayment Or UpdateMode = DataUpdateEnum.Update And TrnProcessType = TransProcessEnum.ProcTransPayment Then  ''--for TOD Generation
-                   CheckAndGenerateTODEntry(True, mvarAuto, mvarBranchCode, mvarTrnDate, mvarAcNo, TransactionNatureEnum.TrnNatureClearingDebit, mvarAmount, IIf(mvarSupervisor = 0, mvarOperator, mvarSupervisor), mvarEntryNode, ErrMsg) '**TOD 
+                   CheckAndGenerateTODEntry(True, mvarAuto, mvarBranchCode, mvarTrnDate, mvarAcNo, TransactionNatureEnum.ClearingDebit, mvarAmount, IIf(mvarSupervisor = 0, mvarOperator, mvarSupervisor), mvarEntryNode, ErrMsg) '**TOD 
                End If
 
                If TrnProcessType = TransProcessEnum.ProcTransPayment Or PostOffLine = True Then

@@ -480,18 +480,18 @@ Partial Public Class bDailyTransactions
                                 .RespondRemark4 = ""
                                 .RespondRemark5 = ""
                                 If .CrDr < 4 Then
-                                    If .CrDr = TransactionNatureEnum.DRCash Then
-                                        .CrDr = TransactionNatureEnum.DRClg
-                                    ElseIf .CrDr = TransactionNatureEnum.CRCash Then
-                                        .CrDr = TransactionNatureEnum.CRClg
+                                    If .CrDr = TransactionNatureEnum.CashDebit Then
+                                        .CrDr = TransactionNatureEnum.ClearingDebit
+                                    ElseIf .CrDr = TransactionNatureEnum.CashCredit Then
+                                        .CrDr = TransactionNatureEnum.ClearingCredit
                                     End If
                                     .Ind = 2
                                     If mvarVoucherType = VoucherTypesEnum.IBITResponse Then .Ind = 1
                                 Else
-                                    If .CrDr = TransactionNatureEnum.DRClg Then
-                                        .CrDr = TransactionNatureEnum.DRCash
-                                    ElseIf .CrDr = TransactionNatureEnum.CRClg Then
-                                        .CrDr = TransactionNatureEnum.CRCash
+                                    If .CrDr = TransactionNatureEnum.ClearingDebit Then
+                                        .CrDr = TransactionNatureEnum.CashDebit
+                                    ElseIf .CrDr = TransactionNatureEnum.ClearingCredit Then
+                                        .CrDr = TransactionNatureEnum.CashCredit
                                     End If
                                     .Ind = 1
                                     If mvarVoucherType = VoucherTypesEnum.IBITResponse Then .Ind = 2

@@ -415,8 +415,8 @@ Partial Public Class bDailyTransactions
 												Return True
 										End Select
 
-									Case TransactionNatureEnum.DebitCheque, TransactionNatureEnum.DebitCash, _
-										TransactionNatureEnum.DebitTransfer
+									Case TransactionNatureEnum.DebitCheque, TransactionNatureEnum.CashDebit, _
+										TransactionNatureEnum.TransferDebit
 										Select Case VoucherType
 											' A conversion debit closes the source deposit only on
 											' authorisation. Other process types leave it open.
@@ -538,7 +538,7 @@ Partial Public Class bDailyTransactions
 		Const strProcedureName As String = g_modName & "." & "UpdateDebitTransfer"
 		Dim ErrorString As String = ""
 		Try
-			If CrDr = TransactionNatureEnum.DebitTransfer Then
+			If CrDr = TransactionNatureEnum.TransferDebit Then
 
 				If (TrnProcessType = TransProcessEnum.UpdateAutho) Or (PostOffLine = True) Then
 					UpdateChequeDetails(UpdateMode)

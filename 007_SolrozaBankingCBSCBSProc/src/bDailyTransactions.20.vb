@@ -759,7 +759,7 @@ Partial Public Class bDailyTransactions
                             End If
                             ' Transfer and renewal debits use transaction type 1, all others type
                             ' 3.
-                            If mvarCrDr = TransactionNatureEnum.DebitTransfer Or mvarCrDr = TransactionNatureEnum.DebitRenewal Then
+                            If mvarCrDr = TransactionNatureEnum.TransferDebit Or mvarCrDr = TransactionNatureEnum.DebitRenewal Then
                                 mvarTrnType = 1
                             Else
                                 mvarTrnType = 3
@@ -846,7 +846,7 @@ Partial Public Class bDailyTransactions
                             ElseIf RemainAmtPayMode = 2 Or RemainAmtPayMode = 3 Then
                                 mvarCrDr = TransactionNatureEnum.Debit
                             End If
-                            If mvarCrDr = TransactionNatureEnum.DebitTransfer Or mvarCrDr = TransactionNatureEnum.DebitRenewal Then
+                            If mvarCrDr = TransactionNatureEnum.TransferDebit Or mvarCrDr = TransactionNatureEnum.DebitRenewal Then
                                 mvarTrnType = 1
                             Else
                                 mvarTrnType = 3
@@ -1435,7 +1435,7 @@ Post_DebitToAccount:
                                 End If
                                 If RemainAmtPayMode = 1 Then
                                     If ExcessInterest < 0 Then
-                                        mvarCrDr = TransactionNatureEnum.DebitTransfer  'Cash
+                                        mvarCrDr = TransactionNatureEnum.TransferDebit  'Cash
                                     Else
                                         mvarCrDr = TransactionNatureEnum.DebitRenewal  'Debit Renewal
                                     End If
@@ -1667,7 +1667,7 @@ Post_DebitToAccount:
                                     ' excess is paid by renewal debit under the renew token;
                                     ' negative excess is taken by transfer.
                                     If ExcessInterest < 0 Then
-                                        mvarCrDr = TransactionNatureEnum.DebitTransfer  'Cash
+                                        mvarCrDr = TransactionNatureEnum.TransferDebit  'Cash
                                     Else
                                         mvarCrDr = TransactionNatureEnum.DebitRenewal  'Debit Renewal
                                     End If

@@ -122,7 +122,7 @@ Partial Public Class bDailyTransactions
                 ' The sign of the difference picks the direction. A difference of -250.00 posts a
                 ' 250.00 clearing debit, +250.00 posts a 250.00 clearing credit, and zero posts a
                 ' credit of 0.
-                CrDr = IIf(crTrnDiffAmt < 0, TransactionNatureEnum.Clearing_Debit, TransactionNatureEnum.Clearing_Credit)
+                CrDr = IIf(crTrnDiffAmt < 0, TransactionNatureEnum.ClearingDebit, TransactionNatureEnum.ClearingCredit)
                 TrnType = 15
 
                 Amount = Math.Abs(crTrnDiffAmt)
@@ -257,7 +257,7 @@ Partial Public Class bDailyTransactions
 
                     Amount = IIf(crChgEntered = 0, crChgCalc, crChgEntered)
                     TrnType = 15
-                    CrDr = TransactionNatureEnum.Transfer_Debit
+                    CrDr = TransactionNatureEnum.TransferDebit
                     VoucherType = VoucherTypesEnum.Account_DR_Charges
                     VoucherTakenFrom = ModuleTypesEnum.Dr_Charges
                     OperatorID = lgOpr
@@ -277,7 +277,7 @@ Partial Public Class bDailyTransactions
                             ' and node. Only the account, nature, voucher type and system flag
                             ' change.
                             AcNo = dblReturnAcno
-                            CrDr = TransactionNatureEnum.Transfer_Credit
+                            CrDr = TransactionNatureEnum.TransferCredit
                             VoucherType = VoucherTypesEnum.Transfer_Voucher
                             SystemGenerated = 1
                             TrnProcessType = TransProcessEnum.Normal
@@ -446,7 +446,7 @@ Partial Public Class bDailyTransactions
                 Me.VoucherTakenFrom = ModuleTypesEnum.OtherPayment
                 Me.TrnProcessType = TransProcessEnum.Cheque_Clearing
                 Me.Status = 0
-                Me.CrDr = TransactionNatureEnum.Transfer_Credit
+                Me.CrDr = TransactionNatureEnum.TransferCredit
                 Me.DenominationFlag = 1
                 Me.SystemGenerated = 1
                 ' This second assignment is the value that gets stored; it overrides
@@ -521,14 +521,14 @@ Partial Public Class bDailyTransactions
                     ' UpdateLoanReversalTransactions, and all other loan transactions go to
                     ' UpdateLoanTranasaction.
                     Select Case CrDr
-                        Case TransactionNatureEnum.Cash_Credit, TransactionNatureEnum.Transfer_Credit
+                        Case TransactionNatureEnum.CashCredit, TransactionNatureEnum.TransferCredit
                             If myAccount.BaseType = BaseTypeEnum.Loans And TrnType <> TransactionTypeEnum.Loan_Amout_withdrawal_Reversal Then
                                 UpdateLoanTranasaction()
                             End If
                             If myAccount.BaseType = BaseTypeEnum.Loans And TrnType = TransactionTypeEnum.Loan_Amout_withdrawal_Reversal Then
                                 UpdateLoanReversalTransactions()
                             End If
-                        Case TransactionNatureEnum.Cash_Debit, TransactionNatureEnum.Clearing_Debit, TransactionNatureEnum.Transfer_Debit
+                        Case TransactionNatureEnum.CashDebit, TransactionNatureEnum.ClearingDebit, TransactionNatureEnum.TransferDebit
                             If myAccount.BaseType = BaseTypeEnum.Loans And TrnType <> TransactionTypeEnum.Loan_Amout_withdrawal_Reversal Then
                                 UpdateLoanTranasaction()
                             End If

@@ -297,10 +297,10 @@ Partial Public Class bDailyTransactions
                         If (vReminderType = EnumClass.RemarksTypeEnum.GeneralTransfer) Or (vReminderType = EnumClass.RemarksTypeEnum.AllTransaction) Then
                             vTemp = vTemp & IIf(IsDBNull(rsTmp("Remarks")), "", rsTmp("Remarks").ToString.Trim) & "|"
                         End If
-                        If (CrDr < EnumClass.TransactionNatureEnum.CashVoucher) And ((vReminderType = EnumClass.RemarksTypeEnum.Withdrawal) Or (vReminderType = EnumClass.RemarksTypeEnum.AllTransaction)) Then
+                        If (CrDr < EnumClass.TransactionNatureEnum.Cash) And ((vReminderType = EnumClass.RemarksTypeEnum.Withdrawal) Or (vReminderType = EnumClass.RemarksTypeEnum.AllTransaction)) Then
                             vTemp = vTemp & IIf(IsDBNull(rsTmp("Remarks")), "", rsTmp("Remarks").ToString.Trim) & "|"
                         End If
-                        If (CrDr >= EnumClass.TransactionNatureEnum.CashVoucher) And ((vReminderType = EnumClass.RemarksTypeEnum.Deposit) Or (vReminderType = EnumClass.RemarksTypeEnum.AllTransaction)) Then
+                        If (CrDr >= EnumClass.TransactionNatureEnum.Cash) And ((vReminderType = EnumClass.RemarksTypeEnum.Deposit) Or (vReminderType = EnumClass.RemarksTypeEnum.AllTransaction)) Then
                             vTemp = vTemp & IIf(IsDBNull(rsTmp("Remarks")), "", rsTmp("Remarks").ToString.Trim) & "|"
                         End If
                     Next
@@ -340,7 +340,7 @@ Partial Public Class bDailyTransactions
                 ' Accounts must already be set, or this line throws.
                 Accounts.AccountMaster.GetRecord(AcNo, True)
                 If Accounts.AccountMaster.InterestIndDr = 2 Then
-                    If (CrDr >= EnumClass.TransactionNatureEnum.CashVoucher) And (VoucherType = EnumClass.VoucherTypesEnum.LoanInterestCollection) And (VoucherTakenFrom = EnumClass.ModuleTypesEnum.LoanModule) And (TrnType = 26) Then
+                    If (CrDr >= EnumClass.TransactionNatureEnum.Cash) And (VoucherType = EnumClass.VoucherTypesEnum.LoanInterestCollection) And (VoucherTakenFrom = EnumClass.ModuleTypesEnum.LoanModule) And (TrnType = 26) Then
                         bLoanIntDtls = New bTrnLoanDetails
                         With bLoanIntDtls
                             .Acno = AcNo
@@ -352,7 +352,7 @@ Partial Public Class bDailyTransactions
                             .TrnDate = TrnDate
                             UpdateLoanIntDetails = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                         End With
-                    ElseIf (CrDr >= EnumClass.TransactionNatureEnum.CashVoucher) And (VoucherType = EnumClass.VoucherTypesEnum.CollectionOverDue) And (VoucherTakenFrom = EnumClass.ModuleTypesEnum.LoanModule) And (TrnType = 26) Then
+                    ElseIf (CrDr >= EnumClass.TransactionNatureEnum.Cash) And (VoucherType = EnumClass.VoucherTypesEnum.CollectionOverDue) And (VoucherTakenFrom = EnumClass.ModuleTypesEnum.LoanModule) And (TrnType = 26) Then
                         bLoanIntDtls = New bTrnLoanDetails
                         With bLoanIntDtls
                             .Acno = AcNo
@@ -464,7 +464,7 @@ Partial Public Class bDailyTransactions
                 With myAccount
                     ' Below CashVoucher the deposit, loan disbursement and sub-interest limits
                     ' apply. At or above it the withdrawal and loan repayment limits apply.
-                    If CrDr < EnumClass.TransactionNatureEnum.CashVoucher Then
+                    If CrDr < EnumClass.TransactionNatureEnum.Cash Then
                         If VoucherType = EnumClass.VoucherTypesEnum.PPFSubDeposit Then
                             vPPFCntrlBO = New bPPFControl
                             vPPFCntrlBO.CurrencyCode = (myAccount.AccountType.CurrencyCode)
@@ -517,7 +517,7 @@ Partial Public Class bDailyTransactions
                         End If
                     End If
 
-                    If CrDr >= EnumClass.TransactionNatureEnum.CashVoucher Then
+                    If CrDr >= EnumClass.TransactionNatureEnum.Cash Then
                         If VoucherType = EnumClass.VoucherTypesEnum.PPFWithdrawal Then
                             ' A withdrawal equal to AvailableWithdrawal passes.
                             If mvarAmount > .PPFMaster.AvailableWithdrawal Then

@@ -90,13 +90,13 @@ Partial Public Class bDailyTransactions
             ' passed in, or when the voucher comes from frmSNT. Otherwise the passed cross rate
             ' stands.
             If objCurrency.GetRecord(pTransAmtCurrency) = True And (pouttransCCyRate = 0 Or mvarVoucherTakenFrom = EnumClass.ModuleTypesEnum.frmSNT) Then
-                If pCrDr = TransactionNatureEnum.Dr Then
+                If pCrDr = TransactionNatureEnum.Debit Then
                     decbuyingRateTransCurr = objCurrency.BuyingRate
-                ElseIf pCrDr = TransactionNatureEnum.DrTrf Then
+                ElseIf pCrDr = TransactionNatureEnum.TransferDebit Then
                     decbuyingRateTransCurr = objCurrency.TransferBuyingRate
-                ElseIf pCrDr = TransactionNatureEnum.Cr Then
+                ElseIf pCrDr = TransactionNatureEnum.Credit Then
                     decbuyingRateTransCurr = objCurrency.SellingRate
-                ElseIf pCrDr = TransactionNatureEnum.CrTrf Then
+                ElseIf pCrDr = TransactionNatureEnum.TransferCredit Then
                     decbuyingRateTransCurr = objCurrency.TransferSellingRate
                 End If
             End If
@@ -104,13 +104,13 @@ Partial Public Class bDailyTransactions
             ' account rate and the round-off both stay 0.
             If objCurrency.GetRecord(pAcCurrency) = True Then
                 'buy and sell rate direction is different for cross currency trn
-                If pCrDr = TransactionNatureEnum.Dr Then
+                If pCrDr = TransactionNatureEnum.Debit Then
                     decSellingRateAcCurr = objCurrency.SellingRate
-                ElseIf pCrDr = TransactionNatureEnum.DrTrf Then
+                ElseIf pCrDr = TransactionNatureEnum.TransferDebit Then
                     decSellingRateAcCurr = objCurrency.TransferSellingRate
-                ElseIf pCrDr = TransactionNatureEnum.Cr Then
+                ElseIf pCrDr = TransactionNatureEnum.Credit Then
                     decSellingRateAcCurr = objCurrency.BuyingRate
-                ElseIf pCrDr = TransactionNatureEnum.CrTrf Then
+                ElseIf pCrDr = TransactionNatureEnum.TransferCredit Then
                     decSellingRateAcCurr = objCurrency.TransferBuyingRate
                 End If
                 If mvarVoucherTakenFrom = EnumClass.ModuleTypesEnum.frmSNT Then
@@ -123,14 +123,14 @@ Partial Public Class bDailyTransactions
             ' the transaction-currency rate. For the other natures it replaces the
             ' account-currency rate.
             If poutBuyRate <> 0 Then
-                If pCrDr < TransactionNatureEnum.Cr Then
+                If pCrDr < TransactionNatureEnum.Credit Then
                     decbuyingRateTransCurr = poutBuyRate
                 Else
                     decSellingRateAcCurr = poutBuyRate
                 End If
             End If
             If poutSellRate <> 0 Then
-                If pCrDr < TransactionNatureEnum.Cr Then
+                If pCrDr < TransactionNatureEnum.Credit Then
                     decSellingRateAcCurr = poutSellRate
                 Else
                     decbuyingRateTransCurr = poutSellRate
@@ -138,7 +138,7 @@ Partial Public Class bDailyTransactions
             End If
             ' Sends the rates back in buy/sell terms. For credit natures the two rates are swapped
             ' compared with the debit natures.
-            If pCrDr <= TransactionNatureEnum.DrTrf Then
+            If pCrDr <= TransactionNatureEnum.TransferDebit Then
                 poutBuyRate = decbuyingRateTransCurr
                 poutSellRate = decSellingRateAcCurr
             Else
@@ -340,15 +340,15 @@ Partial Public Class bDailyTransactions
             mvarCurrencyRate = 1
             ' The nostro leg takes the opposite side of the customer entry: a debit nature becomes
             ' CrTrf, and any other nature becomes DrTrf.
-            If pCrDr <= TransactionNatureEnum.DrTrf Then
-                mvarCrDr = TransactionNatureEnum.CrTrf
+            If pCrDr <= TransactionNatureEnum.TransferDebit Then
+                mvarCrDr = TransactionNatureEnum.TransferCredit
             Else
-                mvarCrDr = TransactionNatureEnum.DrTrf
+                mvarCrDr = TransactionNatureEnum.TransferDebit
             End If
 
             ' Only transfer natures keep the caller's scroll. The scroll value left after
             ' insertion is returned in poutlgNewTrfScrollID.
-            If pCrDr = TransactionNatureEnum.DrTrf Or pCrDr = TransactionNatureEnum.CrTrf Then
+            If pCrDr = TransactionNatureEnum.TransferDebit Or pCrDr = TransactionNatureEnum.TransferCredit Then
                 mvarScrollID = plgScrollID
             Else
                 mvarScrollID = 0
@@ -390,12 +390,12 @@ Partial Public Class bDailyTransactions
                 If mvarAmount <> pcrTrnAmt Then
                     mvarAcNo = pAcno
                     If pcrTrnAmt > mvarAmount Then
-                        If mvarCrDr = TransactionNatureEnum.CrTrf Then
-                            mvarCrDr = TransactionNatureEnum.DrTrf
+                        If mvarCrDr = TransactionNatureEnum.TransferCredit Then
+                            mvarCrDr = TransactionNatureEnum.TransferDebit
                         End If
                     Else
-                        If mvarCrDr = TransactionNatureEnum.DrTrf Then
-                            mvarCrDr = TransactionNatureEnum.CrTrf
+                        If mvarCrDr = TransactionNatureEnum.TransferDebit Then
+                            mvarCrDr = TransactionNatureEnum.TransferCredit
                         End If
                     End If
 
@@ -408,23 +408,23 @@ Partial Public Class bDailyTransactions
                 ' the first leg's scroll (see 376). Other legs keep the caller's nature, and the
                 ' transaction type follows it. A nature not listed below keeps Transfer.
                 If blnIsInterBranchCrossCurrency = True Then
-                    If pCrDr <= TransactionNatureEnum.DrTrf Then
-                        mvarCrDr = TransactionNatureEnum.DrTrf
+                    If pCrDr <= TransactionNatureEnum.TransferDebit Then
+                        mvarCrDr = TransactionNatureEnum.TransferDebit
                     Else
-                        mvarCrDr = TransactionNatureEnum.CrTrf
+                        mvarCrDr = TransactionNatureEnum.TransferCredit
                     End If
                 Else
                     mvarCrDr = pCrDr
                 End If
-                If mvarCrDr = TransactionNatureEnum.DrTrf Or mvarCrDr = TransactionNatureEnum.CrTrf Then
+                If mvarCrDr = TransactionNatureEnum.TransferDebit Or mvarCrDr = TransactionNatureEnum.TransferCredit Then
                     mvarTrnType = TransTypeEnum.Transfer
                 End If
 
-                If mvarCrDr = TransactionNatureEnum.DrClg Or mvarCrDr = TransactionNatureEnum.CrClg Then
+                If mvarCrDr = TransactionNatureEnum.ClearingDebit Or mvarCrDr = TransactionNatureEnum.ClearingCredit Then
                     mvarTrnType = TransTypeEnum.Clearing
                 End If
 
-                If mvarCrDr = TransactionNatureEnum.Dr Or mvarCrDr = TransactionNatureEnum.Cr Then
+                If mvarCrDr = TransactionNatureEnum.Debit Or mvarCrDr = TransactionNatureEnum.Credit Then
                     mvarTrnType = TransTypeEnum.CashPmt
                 End If
 

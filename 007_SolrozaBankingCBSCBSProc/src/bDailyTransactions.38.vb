@@ -412,7 +412,7 @@ Partial Public Class bDailyTransactions
                 mvarParticulars = pParticulars & GetBusinessMessage(BusinessResource.TransResource, "Trn0466")
                 mvarVoucherType = Enums.EnumClass.VoucherTypesEnum.eTransfer
                 mvarVoucherTakenFrom = pOrgVchTakenFrom
-                mvarCrDr = Enums.EnumClass.TransactionNatureEnum.eFlg_Cr
+                mvarCrDr = Enums.EnumClass.TransactionNatureEnum.Credit
                 mvarScrollID = plgScrollID
                 mvarTDBatchNumber = pTDBatchNo
                 mvarSystemGenerated = 1
@@ -440,7 +440,7 @@ Partial Public Class bDailyTransactions
                     mvarAcNo = pPayableAcno
                     mvarTrnType = 3
                     mvarVoucherType = Enums.EnumClass.VoucherTypesEnum.eTDInterestPayable
-                    mvarCrDr = Enums.EnumClass.TransactionNatureEnum.eFlg_Dr   ' Debit
+                    mvarCrDr = Enums.EnumClass.TransactionNatureEnum.Debit   ' Debit
                     ' The debit narration ends with the credited account number.
                     mvarParticulars = mvarParticulars & " " & pAcno
                     If InsertUpdateRecord(DataUpdateEnum.Insert) Then
@@ -694,14 +694,14 @@ Partial Public Class bDailyTransactions
                         PassingMessages &= GetBusinessMessage(BusinessResource.TransResource, "Trn0056") & "|"
                         ' The minor message is added for every nature, but the status code only
                         ' for debits.
-                        If mvarCrDr > TransactionNatureEnum.TransactionNatureCredit Then
+                        If mvarCrDr > TransactionNatureEnum.Credit Then
                             PassTrnMessages = PassTrnMessages & CStr(AccountStatusEnum.AccountStatusMinorStd) & "|"
                         End If
                     End If
                 End If
                 OperationMode = Nothing
 
-                If mvarCrDr > TransactionNatureEnum.TransactionNatureCredit Then
+                If mvarCrDr > TransactionNatureEnum.Credit Then
                     If ChequeNumber = 0 Then
                         ChequeBook = New bChequeBook
                         rsChequeBook = ChequeBook.GetValidChequeBookList(mvarAcNo)
@@ -718,7 +718,7 @@ Partial Public Class bDailyTransactions
             End If
 
 
-            If mvarCrDr < TransactionNatureEnum.TransactionNatureDebit Then
+            If mvarCrDr < TransactionNatureEnum.Debit Then
                 'The credit transaction will be passed.
                 flg = True
                 pReason = 0
@@ -774,7 +774,7 @@ Partial Public Class bDailyTransactions
 
                     ' Debits in an FC bank take the total limit from the limit account table. All
                     ' other cases use the drawing power.
-                    If Me.CrDr = TransactionNatureEnum.TransactionNatureDebit AndAlso GetBankNature() = BankNatureEnum.FC Then
+                    If Me.CrDr = TransactionNatureEnum.Debit AndAlso GetBankNature() = BankNatureEnum.FC Then
 
 
                         ACTotalLimit = New dLimitAccount().getAcTotalLimit(mvarAcNo, mvarTrnDate, False)

@@ -127,7 +127,7 @@ Partial Public Class bDailyTransactions
 
             ' Closing is forced to a debit so the later tests for a nature above CreditTransfer
             ' treat it as a payout.
-            If mAccountType = EnumClass.VoucherTypesEnum.AccountClosing Then mCrDr = EnumClass.TransactionNatureEnum.DBTransfer
+            If mAccountType = EnumClass.VoucherTypesEnum.AccountClosing Then mCrDr = EnumClass.TransactionNatureEnum.TransferDebit
 
             With myAccount.AccountType
                 mInterestPayableAcno = .InterestPayableAccount
@@ -260,7 +260,7 @@ Partial Public Class bDailyTransactions
 
                 mRenewAmtOverMaturity = .RenewAmtOverMaturity
 
-                If mAccountType <> EnumClass.VoucherTypesEnum.AccountClosing AndAlso (mCrDr > EnumClass.TransactionNatureEnum.CreditTransfer) Then
+                If mAccountType <> EnumClass.VoucherTypesEnum.AccountClosing AndAlso (mCrDr > EnumClass.TransactionNatureEnum.TransferCredit) Then
 
                     ' For non-closing debits, excess interest is paid only when interest after
                     ' maturity or holiday interest is enabled. Its payout mode is forced: cash
@@ -293,7 +293,7 @@ Partial Public Class bDailyTransactions
                 End If
 
                 'Deposit A/c Amount Transfer to OverDue A/c
-                If Not (mAccountType = EnumClass.VoucherTypesEnum.AccountInterestPayment) And mvarCrDr > EnumClass.TransactionNatureEnum.CreditTransfer Then
+                If Not (mAccountType = EnumClass.VoucherTypesEnum.AccountInterestPayment) And mvarCrDr > EnumClass.TransactionNatureEnum.TransferCredit Then
                     If mAccountType = EnumClass.VoucherTypesEnum.AccountClosing Then
                         mvarAmount = mRenewAmtFromDepositAmt
                         mvarCrDr = mCrDr
@@ -323,12 +323,12 @@ Partial Public Class bDailyTransactions
                             mvarParticulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0278"), CStr(mvarAmountDebitCredit))
 
                             If RemainAmtPayMode = EnumClass.RemainAmtPayModeEnum.CASH Then
-                                mvarTrnType = EnumClass.TransactionTypesEnum.ttCash
+                                mvarTrnType = EnumClass.TransactionTypesEnum.Cash
                                 mvarCrDr = EnumClass.TransactionNatureEnum.CashWithdrawal
                                 mvarTokenID = mRenewToken
                             Else
-                                mvarTrnType = EnumClass.TransactionTypesEnum.ttTransfer
-                                mvarCrDr = EnumClass.TransactionNatureEnum.DBTransfer
+                                mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
+                                mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
                             End If
 
                             mvarAcNo = mAcNoAlt
@@ -343,8 +343,8 @@ Partial Public Class bDailyTransactions
                                 'Take Amount to Accounts
                                 If RemainAmtPayMode = EnumClass.RemainAmtPayModeEnum.ACCOUNT Then
                                     mvarParticulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0279"), CStr(mvarAmountDebitCredit))
-                                    mvarCrDr = EnumClass.TransactionNatureEnum.CreditTransfer
-                                    mvarTrnType = EnumClass.TransactionTypesEnum.ttTransfer
+                                    mvarCrDr = EnumClass.TransactionNatureEnum.TransferCredit
+                                    mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
                                     mvarAcNo = RemainAmtAcNo
                                     ' A liability target account is posted as
                                     ' AccountTransferToDemandLoan and any other account as a
@@ -360,8 +360,8 @@ Partial Public Class bDailyTransactions
                                 ElseIf RemainAmtPayMode = EnumClass.RemainAmtPayModeEnum.CURRENTACCOUNT Then
                                     mOrgAcNo = AcNo
                                     mvarParticulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0279"), CStr(mvarAmountDebitCredit))
-                                    mvarCrDr = EnumClass.TransactionNatureEnum.CreditTransfer
-                                    mvarTrnType = EnumClass.TransactionTypesEnum.ttTransfer
+                                    mvarCrDr = EnumClass.TransactionNatureEnum.TransferCredit
+                                    mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
 
                                     mvarVoucherType = EnumClass.VoucherTypesEnum.AccountCurrentDeposit
                                     mvarAcNo = mRemitAcno
@@ -442,8 +442,8 @@ Partial Public Class bDailyTransactions
                     If mRenewAmtFromIntPayable > 0 Then
                         mTotInterest = mvarAmount
                         mvarAmount = mRenewAmtFromIntPayable
-                        mvarCrDr = EnumClass.TransactionNatureEnum.DBTransfer
-                        mvarTrnType = EnumClass.TransactionTypesEnum.ttTransfer
+                        mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
+                        mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
                         mvarVoucherType = EnumClass.VoucherTypesEnum.JournalVoucher
                         If mInterestPayableAcno = 0 Then
                             mvarAcNo = mCrInterestAcno
@@ -461,7 +461,7 @@ Partial Public Class bDailyTransactions
                             If Not RemainAmt = 0 And ExcessInterest > 0 Then
                                 If ExcessInterest > RemainAmt + mvarTaxAmount Then
                                     mvarAmount = ExcessInterest - (mvarTaxAmount + RemainAmt)
-                                    mvarCrDr = EnumClass.TransactionNatureEnum.DBTransfer
+                                    mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
                                     mvarTrnType = EnumClass.TransactionTypesEnum.ttNarration
                                     mvarAcNo = mAcNo
                                     mvarDepositNumber = mDepositNumber
@@ -496,13 +496,13 @@ Partial Public Class bDailyTransactions
                                 mvarTokenID = mRenewToken
                                 mvarVoucherType = EnumClass.VoucherTypesEnum.AccountInterestPayment
                             ElseIf (RemainAmtPayMode = EnumClass.RemainAmtPayModeEnum.ACCOUNT) Or (RemainAmtPayMode = EnumClass.RemainAmtPayModeEnum.CURRENTACCOUNT) Then
-                                mvarCrDr = EnumClass.TransactionNatureEnum.DBTransfer
+                                mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
                             End If
 
                             If mvarCrDr = EnumClass.TransactionNatureEnum.CashDeposit Or mvarCrDr = EnumClass.TransactionNatureEnum.CashWithdrawal Then
-                                mvarTrnType = EnumClass.TransactionTypesEnum.ttCash
+                                mvarTrnType = EnumClass.TransactionTypesEnum.Cash
                             Else
-                                mvarTrnType = EnumClass.TransactionTypesEnum.ttTransfer
+                                mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
                             End If
                             If mInterestPayableAcno = 0 Then
                                 mvarAcNo = mCrInterestAcno
@@ -515,8 +515,8 @@ Partial Public Class bDailyTransactions
 
                             If mOK Then
                                 If RemainAmtPayMode = EnumClass.RemainAmtPayModeEnum.ACCOUNT Then
-                                    mvarCrDr = EnumClass.TransactionNatureEnum.CreditTransfer
-                                    mvarTrnType = EnumClass.TransactionTypesEnum.ttTransfer
+                                    mvarCrDr = EnumClass.TransactionNatureEnum.TransferCredit
+                                    mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
                                     ' The account credit is net of maturity tax. Example: 700 - 70
                                     ' = 630.
                                     mvarAmount = mvarAmount - .TdsMaturity
@@ -531,8 +531,8 @@ Partial Public Class bDailyTransactions
                                     mvarVoucherType = EnumClass.VoucherTypesEnum.JournalVoucher
                                 ElseIf RemainAmtPayMode = EnumClass.RemainAmtPayModeEnum.CURRENTACCOUNT Then
                                     mOrgAcNo = AcNo
-                                    mvarCrDr = EnumClass.TransactionNatureEnum.CreditTransfer
-                                    mvarTrnType = EnumClass.TransactionTypesEnum.ttTransfer
+                                    mvarCrDr = EnumClass.TransactionNatureEnum.TransferCredit
+                                    mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
                                     mvarVoucherType = EnumClass.VoucherTypesEnum.AccountCurrentDeposit
                                     mvarAcNo = mRemitAcno
 
@@ -566,7 +566,7 @@ Partial Public Class bDailyTransactions
                                 If mvarInterestDebitToPayable <> 0 Then
                                     mvarAmount = mvarInterestDebitToPayable
                                 End If
-                                mvarCrDr = EnumClass.TransactionNatureEnum.DBTransfer
+                                mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
                                 mvarTrnType = EnumClass.TransactionTypesEnum.ttNarration
                                 mvarAcNo = mAcNo
                                 mvarDepositNumber = mDepositNumber
@@ -595,12 +595,12 @@ Partial Public Class bDailyTransactions
                                 mvarTokenID = mRenewToken
                                 mvarVoucherType = EnumClass.VoucherTypesEnum.AccountInterestPayment
                             ElseIf (RemainAmtPayMode = EnumClass.RemainAmtPayModeEnum.ACCOUNT) Or (RemainAmtPayMode = EnumClass.RemainAmtPayModeEnum.CURRENTACCOUNT) Then
-                                mvarCrDr = EnumClass.TransactionNatureEnum.DBTransfer
+                                mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
                             End If
                             If mvarCrDr = EnumClass.TransactionNatureEnum.CashDeposit Or mvarCrDr = EnumClass.TransactionNatureEnum.CashWithdrawal Then
-                                mvarTrnType = EnumClass.TransactionTypesEnum.ttCash
+                                mvarTrnType = EnumClass.TransactionTypesEnum.Cash
                             Else
-                                mvarTrnType = EnumClass.TransactionTypesEnum.ttTransfer
+                                mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
                             End If
                             If mInterestPayableAcno = 0 Then
                                 mvarAcNo = mCrInterestAcno
@@ -613,8 +613,8 @@ Partial Public Class bDailyTransactions
 
                             If mOK Then
                                 If RemainAmtPayMode = EnumClass.RemainAmtPayModeEnum.ACCOUNT Then
-                                    mvarCrDr = EnumClass.TransactionNatureEnum.CreditTransfer
-                                    mvarTrnType = EnumClass.TransactionTypesEnum.ttTransfer
+                                    mvarCrDr = EnumClass.TransactionNatureEnum.TransferCredit
+                                    mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
                                     mvarAcNo = RemainAmtAcNo
                                     If gBaseType(mvarAcNo) = EnumClass.GLTypesEnum.ggLiability Then
                                         mvarVoucherType = EnumClass.VoucherTypesEnum.AccountTransferToDemandLoan
@@ -627,8 +627,8 @@ Partial Public Class bDailyTransactions
                                     mvarVoucherType = EnumClass.VoucherTypesEnum.JournalVoucher
                                 ElseIf RemainAmtPayMode = EnumClass.RemainAmtPayModeEnum.CURRENTACCOUNT Then
                                     mOrgAcNo = AcNo
-                                    mvarCrDr = EnumClass.TransactionNatureEnum.CreditTransfer
-                                    mvarTrnType = EnumClass.TransactionTypesEnum.ttTransfer
+                                    mvarCrDr = EnumClass.TransactionNatureEnum.TransferCredit
+                                    mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
                                     mvarVoucherType = EnumClass.VoucherTypesEnum.AccountCurrentDeposit
                                     mvarAcNo = mRemitAcno
 
@@ -677,11 +677,11 @@ Partial Public Class bDailyTransactions
                         If RemainAmtPayMode <> EnumClass.RemainAmtPayModeEnum.CASH Then
                             If mvarAmount < ExcessInterest And Not ExcessInterest = 0 Then
                                 If Not mvarAmount = 0 Then
-                                    mvarCrDr = EnumClass.TransactionNatureEnum.DBTransfer
+                                    mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
                                     If Not mInterestPayableAcno = 0 And Not mInterestPayableAcno = mOdInterestAcNo Then
                                         mvarTrnType = EnumClass.TransactionTypesEnum.ttNarration
                                     Else
-                                        mvarTrnType = EnumClass.TransactionTypesEnum.ttTransfer
+                                        mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
                                     End If
                                     mvarAcNo = mAcNo
                                     mvarDepositNumber = mDepositNumber
@@ -695,11 +695,11 @@ Partial Public Class bDailyTransactions
                             ' interest payable account exists.
                             If Not mInterestPayableAcno = 0 And Not mInterestPayableAcno = mOdInterestAcNo Then
                                 If Not mvarAmount = 0 And mvarAmount < ExcessInterest And Not ExcessInterest = 0 Then
-                                    mvarCrDr = EnumClass.TransactionNatureEnum.DBTransfer
+                                    mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
                                     If Not mInterestPayableAcno = 0 And Not mInterestPayableAcno = mOdInterestAcNo Then
                                         mvarTrnType = EnumClass.TransactionTypesEnum.ttNarration
                                     Else
-                                        mvarTrnType = EnumClass.TransactionTypesEnum.ttTransfer
+                                        mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
                                     End If
                                     mvarAcNo = mAcNo
                                     mvarDepositNumber = mDepositNumber
@@ -765,7 +765,7 @@ Partial Public Class bDailyTransactions
                     mvarTokenID = ""
 
                     If mvarTaxAmount <> 0 Then
-                        mvarCrDr = EnumClass.TransactionNatureEnum.DBTransfer
+                        mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
                         mvarParticulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0288"), CStr(mAcNo), CStr(mDepositNumber))
                         ' Tax is capped at the interest still unpaid, which is InterestAmount
                         ' minus (InterestPaid + CummulativeTax). Example: 1000 - (600 + 100) =
@@ -789,7 +789,7 @@ Partial Public Class bDailyTransactions
                         mvarAuto = 0
                         mvarVoucherType = EnumClass.VoucherTypesEnum.AccountTax
                         mvarAcNo = mCrInterestAcno
-                        mvarTrnType = EnumClass.TransactionTypesEnum.ttTransfer
+                        mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
                         mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                         mvarAcNo = mAcNo
                         mvarDepositNumber = mDepositNumber
@@ -808,7 +808,7 @@ Partial Public Class bDailyTransactions
                     'Credit Interest Paid to Deposit A/c from Interest A/c TDSPayableInd
                     If Not mvarInterestCreditToAccount = 0 Then
                         mvarTrnType = EnumClass.TransactionTypesEnum.ttNarration
-                        mvarCrDr = EnumClass.TransactionNatureEnum.CreditTransfer
+                        mvarCrDr = EnumClass.TransactionNatureEnum.TransferCredit
                         mvarAmount = mvarInterestCreditToAccount
                         mvarAuto = 0
                         mvarVoucherType = EnumClass.VoucherTypesEnum.JournalVoucher
@@ -841,7 +841,7 @@ Partial Public Class bDailyTransactions
                             Else
                                 mvarTrnType = EnumClass.TransactionTypesEnum.ttInterestPayment
                             End If
-                            mvarCrDr = EnumClass.TransactionNatureEnum.DBTransfer
+                            mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
                         Else
                             mvarTrnType = mTrnType
                             mvarCrDr = mCrDr
@@ -878,11 +878,11 @@ Partial Public Class bDailyTransactions
 
                         'Debit Interest Debit Disc to Interest PL A/c Debit
                         If Not mvarInterestCreditToPL = 0 Then
-                            mvarCrDr = EnumClass.TransactionNatureEnum.DBTransfer
+                            mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
                             ' A narration type from the previous leg is kept, so the PL leg stays
                             ' a narration on the deposit.
                             If mvarTrnType <> EnumClass.TransactionTypesEnum.ttNarration Then
-                                mvarTrnType = EnumClass.TransactionTypesEnum.ttTransfer
+                                mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
                             End If
                             mvarParticulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0289"), CStr(mAcNo), CStr(mDepositNumber))
                             mvarAmount = mvarInterestCreditToPL
@@ -906,8 +906,8 @@ Partial Public Class bDailyTransactions
 
                         'Debit Interest Debit Disc to Interest PL A/c Debit
                         If Not mvarInterestCreditToPL = 0 Then
-                            mvarCrDr = EnumClass.TransactionNatureEnum.DBTransfer
-                            mvarTrnType = EnumClass.TransactionTypesEnum.ttTransfer
+                            mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
+                            mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
                             mvarParticulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0289"), CStr(mAcNo), CStr(mDepositNumber))
                             mvarAmount = mvarInterestCreditToPL
                             If mvarAmount > 0 Then
@@ -924,8 +924,8 @@ SkipInterestToPL:
 
                     'Debit Interest to Account
                     If Not mvarAmountDebitToAccount = 0 Then
-                        mvarCrDr = EnumClass.TransactionNatureEnum.DBTransfer
-                        mvarTrnType = EnumClass.TransactionTypesEnum.ttTransfer
+                        mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
+                        mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
                         mvarAmount = mvarAmountDebitToAccount
                         If mvarAmount > 0 Then
                             mvarAuto = 0
@@ -1020,10 +1020,10 @@ SkipInterestToPL:
                                 ' A DBNull interest-paid account becomes 0.
                                 mvarAcNo = CDbl(IIf(IsDBNull(.InterestPaidAccount), 0, .InterestPaidAccount))
                                 mvarParticulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0290"), CStr(mAcNo), CStr(mDepositNumber))
-                                mvarTrnType = EnumClass.TransactionTypesEnum.ttCash
+                                mvarTrnType = EnumClass.TransactionTypesEnum.Cash
                                 mvarAmount = ExcessInterest
-                                mvarCrDr = EnumClass.TransactionNatureEnum.DBTransfer
-                                mvarTrnType = EnumClass.TransactionTypesEnum.ttTransfer
+                                mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
+                                mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
 
                                 ' The GL leg must carry no deposit number. The number is stashed
                                 ' and put back, and mRegisterNumber is cleared so a later leg
@@ -1041,10 +1041,10 @@ SkipInterestToPL:
                                     If mOK Then
                                         mvarAcNo = mCrInterestAcno
                                         mvarParticulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0290"), CStr(mAcNo), CStr(mDepositNumber))
-                                        mvarTrnType = EnumClass.TransactionTypesEnum.ttCash
+                                        mvarTrnType = EnumClass.TransactionTypesEnum.Cash
                                         mvarAmount = ExcessInterest
-                                        mvarCrDr = EnumClass.TransactionNatureEnum.CreditTransfer
-                                        mvarTrnType = EnumClass.TransactionTypesEnum.ttTransfer
+                                        mvarCrDr = EnumClass.TransactionNatureEnum.TransferCredit
+                                        mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
 
                                         If mvarDepositNumber <> 0 Then
                                             mRegisterNumber = mvarDepositNumber
@@ -1057,7 +1057,7 @@ SkipInterestToPL:
 
                                     mvarAcNo = mCrInterestAcno
                                     mvarParticulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0291"), CStr(mAcNo), CStr(mDepositNumber))
-                                    mvarTrnType = EnumClass.TransactionTypesEnum.ttCash
+                                    mvarTrnType = EnumClass.TransactionTypesEnum.Cash
                                     ' Rule for the excess-interest payout amount, applied in the
                                     ' same order every time it repeats below. Use RemainAmt when
                                     ' it is smaller than the excess; otherwise the excess net of
@@ -1078,17 +1078,17 @@ SkipInterestToPL:
 
                                     If RemainAmtPayMode = EnumClass.RemainAmtPayModeEnum.CASH Then
                                         mvarCrDr = EnumClass.TransactionNatureEnum.CashWithdrawal
-                                        mvarTrnType = EnumClass.TransactionTypesEnum.ttCash
+                                        mvarTrnType = EnumClass.TransactionTypesEnum.Cash
                                         mvarTokenID = mRenewToken
                                     ElseIf RemainAmtPayMode = EnumClass.RemainAmtPayModeEnum.ACCOUNT Then
-                                        mvarCrDr = EnumClass.TransactionNatureEnum.DBTransfer
-                                        mvarTrnType = EnumClass.TransactionTypesEnum.ttTransfer
+                                        mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
+                                        mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
                                     ElseIf RemainAmtPayMode = EnumClass.RemainAmtPayModeEnum.CURRENTACCOUNT Then
-                                        mvarCrDr = EnumClass.TransactionNatureEnum.DBTransfer
-                                        mvarTrnType = EnumClass.TransactionTypesEnum.ttTransfer
+                                        mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
+                                        mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
                                     Else
-                                        mvarCrDr = EnumClass.TransactionNatureEnum.DBTransfer
-                                        mvarTrnType = EnumClass.TransactionTypesEnum.ttTransfer
+                                        mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
+                                        mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
                                     End If
 
                                     If mvarDepositNumber <> 0 Then
@@ -1105,7 +1105,7 @@ SkipInterestToPL:
                                 ElseIf Not mInterestPayableAcno = 0 And Not mInterestPayableAcno = mOdInterestAcNo Then
                                     mvarAcNo = mCrInterestAcno
                                     mvarParticulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0291"), CStr(mAcNo), CStr(mDepositNumber))
-                                    mvarTrnType = EnumClass.TransactionTypesEnum.ttCash
+                                    mvarTrnType = EnumClass.TransactionTypesEnum.Cash
 
                                     ' Unlike the closing form above, a zero RemainAmt is skipped
                                     ' here. Example: excess 500, remain 0, tax 50 pays 450 instead
@@ -1121,7 +1121,7 @@ SkipInterestToPL:
                                     End If
 
                                     mvarCrDr = EnumClass.TransactionNatureEnum.CashWithdrawal
-                                    mvarTrnType = EnumClass.TransactionTypesEnum.ttCash
+                                    mvarTrnType = EnumClass.TransactionTypesEnum.Cash
                                     mvarTokenID = mRenewToken
                                     If mvarAmount <> 0 Then
                                         mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
@@ -1143,8 +1143,8 @@ SkipInterestToPL:
                                             mvarAmount = ExcessInterest
                                         End If
                                         If RemainAmtPayMode = EnumClass.RemainAmtPayModeEnum.ACCOUNT Then
-                                            mvarCrDr = EnumClass.TransactionNatureEnum.CreditTransfer
-                                            mvarTrnType = EnumClass.TransactionTypesEnum.ttTransfer
+                                            mvarCrDr = EnumClass.TransactionNatureEnum.TransferCredit
+                                            mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
                                             mvarAcNo = RemainAmtAcNo
                                             If gBaseType(mvarAcNo) = EnumClass.GLTypesEnum.ggLiability Then
                                                 mvarVoucherType = EnumClass.VoucherTypesEnum.AccountTransferToDemandLoan
@@ -1158,8 +1158,8 @@ SkipInterestToPL:
                                             End If
                                         ElseIf RemainAmtPayMode = EnumClass.RemainAmtPayModeEnum.CURRENTACCOUNT Then
                                             mOrgAcNo = AcNo
-                                            mvarCrDr = EnumClass.TransactionNatureEnum.CreditTransfer
-                                            mvarTrnType = EnumClass.TransactionTypesEnum.ttTransfer
+                                            mvarCrDr = EnumClass.TransactionNatureEnum.TransferCredit
+                                            mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
                                             mvarAcNo = mRemitAcno
                                             mvarVoucherType = EnumClass.VoucherTypesEnum.AccountCurrentDeposit
 
@@ -1204,7 +1204,7 @@ SkipInterestToPL:
                                 mvarParticulars = GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0294")
 
                                 mvarAmount = ExcessInterest
-                                mvarCrDr = EnumClass.TransactionNatureEnum.CreditTransfer
+                                mvarCrDr = EnumClass.TransactionNatureEnum.TransferCredit
                                 ' For closing, the full excess is credited to the deposit as a
                                 ' narration whichever account setup applies.
                                 If Not mInterestPayableAcno = 0 And Not mInterestPayableAcno = mOdInterestAcNo Then
@@ -1216,16 +1216,16 @@ SkipInterestToPL:
                             Else
                                 mvarParticulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0294"), CStr(mAcNo), CStr(mDepositNumber))
                                 mvarAmount = ExcessInterest
-                                mvarCrDr = EnumClass.TransactionNatureEnum.CreditTransfer
+                                mvarCrDr = EnumClass.TransactionNatureEnum.TransferCredit
 
                                 ' Outside closing, the excess is credited to the overdue interest
                                 ' GL and mirrored as a narration on the deposit.
                                 If Not mInterestPayableAcno = 0 And Not mInterestPayableAcno = mOdInterestAcNo Then
                                     mvarAcNo = mCrInterestAcno
-                                    mvarTrnType = EnumClass.TransactionTypesEnum.ttTransfer
+                                    mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
                                 Else
                                     mvarAcNo = mCrInterestAcno
-                                    mvarTrnType = EnumClass.TransactionTypesEnum.ttTransfer
+                                    mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
                                 End If
                                 mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
 
@@ -1252,7 +1252,7 @@ SkipInterestToPL:
                                     Else
                                         mvarAmount = ExcessInterest
                                     End If
-                                    mvarCrDr = EnumClass.TransactionNatureEnum.DBTransfer
+                                    mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
                                     mvarTrnType = EnumClass.TransactionTypesEnum.ttNarration
                                     If mvarAmount <> 0 Then
                                         mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
@@ -1276,7 +1276,7 @@ SkipInterestToPL:
                                     mvarAcNo = mAcNo
                                     mvarDepositNumber = mDepositNumber
                                     mvarTrnType = EnumClass.TransactionTypesEnum.ttNarration
-                                    mvarCrDr = EnumClass.TransactionNatureEnum.DBTransfer
+                                    mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
                                     If mvarAmount <> 0 Then
                                         mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                     End If
@@ -1286,21 +1286,21 @@ SkipInterestToPL:
                                     mvarAcNo = mAcNo
                                     mvarDepositNumber = mDepositNumber
                                     mvarTrnType = EnumClass.TransactionTypesEnum.ttNarration
-                                    mvarCrDr = EnumClass.TransactionNatureEnum.DBTransfer
+                                    mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
                                     If mvarAmount <> 0 Then
                                         mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                     End If
                                 Else
                                     mvarAcNo = mCrInterestAcno
                                     mvarCrDr = EnumClass.TransactionNatureEnum.CashWithdrawal
-                                    mvarTrnType = EnumClass.TransactionTypesEnum.ttCash
+                                    mvarTrnType = EnumClass.TransactionTypesEnum.Cash
                                     If mvarAmount <> 0 Then
                                         mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                     End If
                                     mvarAcNo = mAcNo
                                     mvarTrnType = EnumClass.TransactionTypesEnum.ttNarration
                                     mvarDepositNumber = mDepositNumber
-                                    mvarCrDr = EnumClass.TransactionNatureEnum.DBTransfer
+                                    mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
                                     If mvarAmount <> 0 Then
                                         mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                     End If
@@ -1325,7 +1325,7 @@ SkipInterestToPL:
                         mvarTokenID = ""
                     End If
 
-                    If mvarCrDr > EnumClass.TransactionNatureEnum.CreditTransfer Then
+                    If mvarCrDr > EnumClass.TransactionNatureEnum.TransferCredit Then
                         If mAccountType = EnumClass.VoucherTypesEnum.AdjWithdrawal Then
                             ' AdjWithdrawal closes the deposit only when part withdrawals equal
                             ' the deposit within 0.001. Example: 10000 against 9999.9995 closes.
@@ -1373,8 +1373,8 @@ SkipInterestToPL:
                         mvarAcNo = mCrInterestAcno
                         mvarDepositNumber = 0
                         mvarAcType = CShort(Me(mvarAcNo))
-                        mvarCrDr = EnumClass.TransactionNatureEnum.CreditTransfer
-                        mvarTrnType = EnumClass.TransactionTypesEnum.ttTransfer
+                        mvarCrDr = EnumClass.TransactionNatureEnum.TransferCredit
+                        mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
                         mvarLedgerNumber = myAccount.Ledger
 
                         If CBool(mvarInterestCreditToPayable) Then
@@ -1412,11 +1412,11 @@ SkipInterestToPL:
                                 mvarAmount = mvarInterestDebitToPayable
                                 If mInterestPayableAcno = 0 Or Not mInterestPayableAcno = mOdInterestAcNo Then
                                     If myAccount.DepositMaster.InterestAmount > myAccount.DepositMaster.InterestPaid And myAccount.DepositMaster.PreMatureInterest < myAccount.DepositMaster.InterestPaid And myAccount.DepositMaster.IsPreMature Then
-                                        mvarTrnType = EnumClass.TransactionTypesEnum.ttTransfer
-                                        mvarCrDr = EnumClass.TransactionNatureEnum.DBTransfer
+                                        mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
+                                        mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
                                     ElseIf myAccount.DepositMaster.IsPreMature And myAccount.DepositMaster.PreMatureInterest < myAccount.DepositMaster.InterestAmount Then
-                                        mvarTrnType = EnumClass.TransactionTypesEnum.ttTransfer
-                                        mvarCrDr = EnumClass.TransactionNatureEnum.DBTransfer
+                                        mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
+                                        mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
                                     Else
                                         mvarCrDr = mCrDr
                                         mvarTrnType = mTrnType
@@ -1430,7 +1430,7 @@ SkipInterestToPL:
                             End If
                         ElseIf mInterestAccrued > 0 And mNature = 1 Then
                             mvarCrDr = EnumClass.TransactionNatureEnum.CashWithdrawal
-                            mvarTrnType = EnumClass.TransactionTypesEnum.ttCash
+                            mvarTrnType = EnumClass.TransactionTypesEnum.Cash
                             If mInterestAccrued <= mvarInterestDebitToPayable Then
                                 mvarAmount = mInterestAccrued
                                 If mvarAmount > 0 Then
@@ -1467,8 +1467,8 @@ SkipInterestToPL:
                         mvarTokenID = ""
 
                         If Not mvarInterestCreditToPL = 0 Then
-                            mvarCrDr = EnumClass.TransactionNatureEnum.DBTransfer
-                            mvarTrnType = EnumClass.TransactionTypesEnum.ttTransfer
+                            mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
+                            mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
                             mvarAmount = mvarInterestCreditToPL
                             If mvarAmount > 0 Then
                                 mvarAuto = 0
@@ -1479,11 +1479,11 @@ SkipInterestToPL:
                         If Not mvarExcessInterestDebitToPayable = 0 Then
                             If RemainAmtPayMode = EnumClass.RemainAmtPayModeEnum.CASH Then
                                 mvarCrDr = EnumClass.TransactionNatureEnum.CashWithdrawal
-                                mvarTrnType = EnumClass.TransactionTypesEnum.ttCash
+                                mvarTrnType = EnumClass.TransactionTypesEnum.Cash
                                 mvarTokenID = mRenewToken
                             Else
-                                mvarCrDr = EnumClass.TransactionNatureEnum.DBTransfer
-                                mvarTrnType = EnumClass.TransactionTypesEnum.ttTransfer
+                                mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
+                                mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
                             End If
                             mvarAmount = mvarExcessInterestDebitToPayable
                             If mvarAmount > 0 Then
@@ -1508,11 +1508,11 @@ SkipInterestToPL:
                         mvarAcNo = mInterestPayableAcno
                         mvarDepositNumber = 0
                         mvarAcType = CShort(Me(mInterestPayableAcno))
-                        mvarTrnType = EnumClass.TransactionTypesEnum.ttTransfer
+                        mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
                         mvarLedgerNumber = myAccount.Ledger
 
                         If Not mvarInterestProvisionCreditToPayable = 0 Then
-                            mvarCrDr = EnumClass.TransactionNatureEnum.CreditTransfer
+                            mvarCrDr = EnumClass.TransactionNatureEnum.TransferCredit
                             mvarAmount = mvarInterestProvisionCreditToPayable
                             mvarAuto = 0
                             mvarVoucherType = EnumClass.VoucherTypesEnum.JournalVoucher
@@ -1530,18 +1530,18 @@ SkipInterestToPL:
                         mvarAcNo = mCrInterestAcno
                         mvarDepositNumber = 0
                         mvarAcType = CShort(Me(mvarAcNo))
-                        mvarTrnType = EnumClass.TransactionTypesEnum.ttTransfer
+                        mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
                         mvarLedgerNumber = myAccount.Ledger
 
                         If Not mvarInterestProvisionCreditToPayable = 0 Then
-                            mvarCrDr = EnumClass.TransactionNatureEnum.CreditTransfer
+                            mvarCrDr = EnumClass.TransactionNatureEnum.TransferCredit
                             mvarAmount = mvarInterestProvisionCreditToPayable
                             mvarAuto = 0
                             mvarVoucherType = EnumClass.VoucherTypesEnum.JournalVoucher
                             mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                         End If
                         If Not mvarInterestProvisionDebitToPayable = 0 Then
-                            mvarCrDr = EnumClass.TransactionNatureEnum.DBTransfer
+                            mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
                             mvarAmount = mvarInterestProvisionDebitToPayable
                             mvarAuto = 0
                             mvarVoucherType = EnumClass.VoucherTypesEnum.JournalVoucher
@@ -1558,8 +1558,8 @@ SkipInterestToPL:
                     mvarAcNo = mBaseAcno
                     mvarDepositNumber = 0
                     mvarAcType = CShort(Me(mvarAcNo))
-                    mvarCrDr = EnumClass.TransactionNatureEnum.CreditTransfer
-                    mvarTrnType = EnumClass.TransactionTypesEnum.ttTransfer
+                    mvarCrDr = EnumClass.TransactionNatureEnum.TransferCredit
+                    mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
                     mvarAmount = mvarTaxAmount
                     mvarLedgerNumber = myAccount.Ledger
                     mvarAuto = 0
@@ -1575,29 +1575,29 @@ SkipInterestToPL:
                     mvarAcNo = mFreezeAmtAcNo
                     mvarDepositNumber = 0
                     mvarAcType = CShort(Me(mvarAcNo))
-                    mvarTrnType = EnumClass.TransactionTypesEnum.ttTransfer
+                    mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
                     mvarLedgerNumber = myAccount.Ledger
                     mvarVoucherType = EnumClass.VoucherTypesEnum.JournalVoucher
                     If Not mvarInterestCreditToPL = 0 Then
-                        mvarCrDr = EnumClass.TransactionNatureEnum.CreditTransfer
+                        mvarCrDr = EnumClass.TransactionNatureEnum.TransferCredit
                         mvarAmount = mvarInterestCreditToPL
                         mvarAuto = 0
                         mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                     End If
                     If Not mvarInterestDebitToPL = 0 Then
-                        mvarCrDr = EnumClass.TransactionNatureEnum.DBTransfer
+                        mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
                         mvarAmount = mvarInterestDebitToPL
                         mvarAuto = 0
                         mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                     End If
                     If Not mvarInterestProvisionCreditToPL = 0 Then
-                        mvarCrDr = EnumClass.TransactionNatureEnum.CreditTransfer
+                        mvarCrDr = EnumClass.TransactionNatureEnum.TransferCredit
                         mvarAmount = mvarInterestProvisionCreditToPL
                         mvarAuto = 0
                         mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                     End If
                     If Not mvarInterestProvisionDebitToPL = 0 Then
-                        mvarCrDr = EnumClass.TransactionNatureEnum.DBTransfer
+                        mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
                         mvarAmount = mvarInterestProvisionDebitToPL
                         mvarAuto = 0
                         mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)

@@ -349,9 +349,9 @@ Partial Public Class bDailyTransactions
                 mReturn = False
             Else
                 Select Case CrDr
-                    Case TransactionNatureEnum.dtChargesDebit, TransactionNatureEnum.dtContraDebit, TransactionNatureEnum.Debit
+                    Case TransactionNatureEnum.dtChargesDebit, TransactionNatureEnum.ContraDebit, TransactionNatureEnum.Debit
                         mReturn = IsValidDebitsforchg()
-                    Case TransactionNatureEnum.Credit, TransactionNatureEnum.dtChargesCredit, TransactionNatureEnum.dtContraCredit
+                    Case TransactionNatureEnum.Credit, TransactionNatureEnum.dtChargesCredit, TransactionNatureEnum.ContraCredit
                         mReturn = IsValidCredits()
                 End Select
             End If
@@ -429,7 +429,7 @@ Partial Public Class bDailyTransactions
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0023") & "|"
                         isValidAccount = False
                     Case AccountStatusEnum.asPartialFreezed
-                        If CrDr = TransactionNatureEnum.Debit Or CrDr = TransactionNatureEnum.dtChargesDebit Or CrDr = TransactionNatureEnum.dtContraDebit Then
+                        If CrDr = TransactionNatureEnum.Debit Or CrDr = TransactionNatureEnum.dtChargesDebit Or CrDr = TransactionNatureEnum.ContraDebit Then
                             ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0024") & "|"
                             isValidAccount = False
                         End If
@@ -559,7 +559,7 @@ Partial Public Class bDailyTransactions
 
                 'Check TRansfer, trn currency
                 'specially for transfer credits
-                If mvarCrDr = Solroza.Banking.CBS.Enums.EnumClass.TransactionNatureEnum.dtContraDebit And (TrnProcessType = TransProcessEnum.tsAuthorisation _
+                If mvarCrDr = Solroza.Banking.CBS.Enums.EnumClass.TransactionNatureEnum.ContraDebit And (TrnProcessType = TransProcessEnum.tsAuthorisation _
                     Or TrnProcessType = TransProcessEnum.tsRestore) Then
                     ' A contra debit at authorisation or restore is fixed to the account currency.
                     ' When the transfer debit currency is known, it must match.
@@ -572,7 +572,7 @@ Partial Public Class bDailyTransactions
                         End If
                     End If
                 End If
-                If mvarCrDr = Solroza.Banking.CBS.Enums.EnumClass.TransactionNatureEnum.dtContraCredit And (TrnProcessType = TransProcessEnum.tsAuthorisation _
+                If mvarCrDr = Solroza.Banking.CBS.Enums.EnumClass.TransactionNatureEnum.ContraCredit And (TrnProcessType = TransProcessEnum.tsAuthorisation _
                     Or TrnProcessType = TransProcessEnum.tsRestore) Then
                     If TrfDrCurrencyCode <> "" Then
                         ' A contra credit takes the debit leg's currency, so both legs convert
@@ -656,7 +656,7 @@ Partial Public Class bDailyTransactions
 
                         'Warning Message Remittance Rate Used
                         If TrnProcessType = TransProcessEnum.tsAuthorisation Or TrnProcessType = TransProcessEnum.tsRestore Or TrnProcessType = TransProcessEnum.tsCashAuthorisation Then
-                            If (CrDr = TransactionNatureEnum.Debit Or CrDr = TransactionNatureEnum.dtContraDebit) And RemitDetails.ModuleType = ModuleTypesEnum.DemandDraft Then
+                            If (CrDr = TransactionNatureEnum.Debit Or CrDr = TransactionNatureEnum.ContraDebit) And RemitDetails.ModuleType = ModuleTypesEnum.DemandDraft Then
                                 ' Bank draft debits show rates to seven decimals, for example
                                 ' 1.2345678, while other cases round to four, giving 1.2346.
                                 WarningMessages = WarningMessages & String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0067"), curConverAmt.ToString("0.0000"), _

@@ -467,12 +467,12 @@ Partial Public Class bDailyTransactions
                         ' Only credits (mCRDR 2) copy the scroll and batch numbers from this
                         ' object.
                         If mCRDR = 2 Then
-                            oDailyVch.CrDr = TransactionNatureEnum.TrnCr
+                            oDailyVch.CrDr = TransactionNatureEnum.Credit
                             oDailyVch.ScrollID = ScrollID
                             oDailyVch.TDBatchNumber = TDBatchNumber
                             .TrnType = Solroza.Banking.CBS.Enums.EnumClass.TrnTypeEnum.CreditEntry
                         Else
-                            oDailyVch.CrDr = TransactionNatureEnum.TrnDr
+                            oDailyVch.CrDr = TransactionNatureEnum.Debit
                             .TrnType = Solroza.Banking.CBS.Enums.EnumClass.TrnTypeEnum.DebitEntry
 
                         End If
@@ -517,12 +517,12 @@ Partial Public Class bDailyTransactions
             oDailyVch.Particulars = "Installment Received From A/c " & mAcno
             oDailyVch.TrnDate = pTrnDate
             If mCRDR = 2 Then
-                oDailyVch.CrDr = TransactionNatureEnum.TrnCr
+                oDailyVch.CrDr = TransactionNatureEnum.Credit
                 oDailyVch.ScrollID = ScrollID
                 oDailyVch.TDBatchNumber = TDBatchNumber
                 oDailyVch.TrnType = Solroza.Banking.CBS.Enums.EnumClass.TrnTypeEnum.CreditEntry
             Else
-                oDailyVch.CrDr = TransactionNatureEnum.TrnDr
+                oDailyVch.CrDr = TransactionNatureEnum.Debit
                 oDailyVch.TrnType = Solroza.Banking.CBS.Enums.EnumClass.TrnTypeEnum.DebitEntry
 
             End If

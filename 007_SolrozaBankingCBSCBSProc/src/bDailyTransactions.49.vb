@@ -84,7 +84,7 @@ Partial Public Class bDailyTransactions
             ' ADPC below can be reached.
             If (_BankNature = BankNatureEnum.DR Or _BankNature = BankNatureEnum.DRCoop OrElse (System.Configuration.ConfigurationManager.AppSettings("BankShortName") & "").ToUpper = "MIDETIA") And myAccount.BaseType = AccountTypeEnum.byLoanNatureADPC Then
 
-            ElseIf mvarCrDr < TransactionNatureEnum.DrCash Or myAccount.BaseType < AccountTypeEnum.byLoanNatureTL0 Or myAccount.BaseType > AccountTypeEnum.byLoanNatureADPC Then
+            ElseIf mvarCrDr < TransactionNatureEnum.CashDebit Or myAccount.BaseType < AccountTypeEnum.byLoanNatureTL0 Or myAccount.BaseType > AccountTypeEnum.byLoanNatureADPC Then
                 IsValidForBalanceShortCharges = True
                 Exit Function
             End If
@@ -127,7 +127,7 @@ Partial Public Class bDailyTransactions
                 ' A credit to an ADPC loan with default passing may not leave the loan in credit.
                 ' Example: ClearBalance -1000 and a recovery of 1200 give +200, which fails. With
                 ' no recovery principle set, the whole amount counts.
-                If myAccount.BaseType = AccountTypeEnum.byLoanNatureADPC And (CrDr = TransactionNatureEnum.CrCash Or CrDr = TransactionNatureEnum.CrClearing Or CrDr = TransactionNatureEnum.CrTransfer) Then
+                If myAccount.BaseType = AccountTypeEnum.byLoanNatureADPC And (CrDr = TransactionNatureEnum.CashCredit Or CrDr = TransactionNatureEnum.ClearingCredit Or CrDr = TransactionNatureEnum.TransferCredit) Then
                     If AcStd = StandardCodesEnum.DefaultPassingEnum Then  'Default Passing Indicator For OD Loan 
                         LoanRecAmt = Me.LoanRecPrinciple
                         If LoanRecAmt = 0 Then LoanRecAmt = tmpAmt
@@ -177,7 +177,7 @@ Partial Public Class bDailyTransactions
 
                 ' Cherat cash debits use the account's total limit as at the transaction date
                 ' instead of DrawingPower.
-                If CrDr = TransactionNatureEnum.DrCash AndAlso _BankNature = BankNatureEnum.Cherat Then
+                If CrDr = TransactionNatureEnum.CashDebit AndAlso _BankNature = BankNatureEnum.Cherat Then
                     Dim AdvanceLimitAC As New dLimitAccount
                     DrPowr = AdvanceLimitAC.getAcTotalLimit(mvarAcNo, mvarTrnDate, False)
                 Else
@@ -263,7 +263,7 @@ Partial Public Class bDailyTransactions
                 ' indicators say so.
                 If AcStd = StandardCodesEnum.Loan_Passing_With_Balance_Short Then
                     Return False
-                ElseIf CrDr = TransactionNatureEnum.DrClearing And (TrnProcessType = TransProcessEnum.Normal Or TrnProcessType = TransProcessEnum.FromBatch) Then
+                ElseIf CrDr = TransactionNatureEnum.ClearingDebit And (TrnProcessType = TransProcessEnum.Normal Or TrnProcessType = TransProcessEnum.FromBatch) Then
                     Return True
                 ElseIf AcStd = StandardCodesEnum.NoDebitBalanceAllowedinAc AndAlso PassingBetweenTrn = StandardCodesEnum.NoDebitBalanceAllowedinAc Then
                     Return False
@@ -353,14 +353,14 @@ Partial Public Class bDailyTransactions
             isTrnValidForCASHLimit = True
             objAcType = New bAccountType
             If objAcType.GetRecord(intAcType, pCurrencyCode) Then
-                If intCrDr <> TransactionNatureEnum.CrClearing And intCrDr < 4 Then
+                If intCrDr <> TransactionNatureEnum.ClearingCredit And intCrDr < 4 Then
                     If crAmount > objAcType.CrCashTrnsLimit Then
                         isTrnValidForCASHLimit = False
                         ErrorStr = ErrorStr & "Trn amount cannot be greater than Cr Cash/Trns Limit |"
                     End If
                 End If
 
-                If intCrDr <> TransactionNatureEnum.DrClearing And intCrDr > 3 Then
+                If intCrDr <> TransactionNatureEnum.ClearingDebit And intCrDr > 3 Then
 
                     If crAmount > objAcType.DrCashTrnsLimit Then
 
@@ -400,7 +400,7 @@ Partial Public Class bDailyTransactions
                     mDailyTrnObj = New dDailytransactions
                     If mDailyTrnObj.IsValidForInterBrTransaction(pAcno, pCRDr, mAcTypeObj.IBPeriod, mIBPeriod, amount, afType) Then
                         Select Case pCRDr
-                            Case TransactionNatureEnum.CrCash, TransactionNatureEnum.DrCash
+                            Case TransactionNatureEnum.CashCredit, TransactionNatureEnum.CashDebit
                                 ' The limit is hit when the count reaches the record limit or the
                                 ' running total reaches the amount limit. Example: limit 10000,
                                 ' earlier 7000 and new 3000 make 10000, which fails. Both limits
@@ -411,14 +411,14 @@ Partial Public Class bDailyTransactions
                                 Else
                                     Return True
                                 End If
-                            Case TransactionNatureEnum.CrClearing, TransactionNatureEnum.DrClearing
+                            Case TransactionNatureEnum.ClearingCredit, TransactionNatureEnum.ClearingDebit
                                 If (afType >= mAcTypeObj.IBClgRec Or (amount + pTrnAmount >= mAcTypeObj.IBClgLimit)) And ((mAcTypeObj.IBClgRec <> 0) Or (mAcTypeObj.IBClgLimit <> 0)) Then
                                     mMsg = "Inter Branch Clearing Transaction Limit For the A/c is Over."
                                     Return False
                                 Else
                                     Return True
                                 End If
-                            Case TransactionNatureEnum.CrTransfer, TransactionNatureEnum.DrTransfer
+                            Case TransactionNatureEnum.TransferCredit, TransactionNatureEnum.TransferDebit
                                 If (afType >= mAcTypeObj.IBTrfRec Or (amount + pTrnAmount >= mAcTypeObj.IBTrfLimit)) And ((mAcTypeObj.IBTrfRec <> 0) Or (mAcTypeObj.IBTrfLimit <> 0)) Then
                                     mMsg = "Inter Branch Transfer Transaction Limit For the A/c is Over."
                                     Return False

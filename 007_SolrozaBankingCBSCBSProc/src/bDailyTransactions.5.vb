@@ -277,7 +277,7 @@ CheckAnnualBalance:
             End If
             '#End Region
             Select Case CrDr
-                Case TransactionNatureEnum.Credit, TransactionNatureEnum.CashDeposite, TransactionNatureEnum.ContraCredit
+                Case TransactionNatureEnum.Credit, TransactionNatureEnum.CashDeposit, TransactionNatureEnum.ContraCredit
                     ' IsValid is still True when execution reaches here, because every earlier
                     ' failure jumped to ValidationEnd. The result of the credit or debit check
                     ' therefore decides the outcome.

@@ -74,7 +74,7 @@ Partial Public Class bDepositBooking
                         .AcType = Val(Mid(.AcNo, 5, 3))
                         .Amount = CDec(mRows(mIndex)("InstructionAmount"))
                         .BranchCode = mRRow("RefBranchCode")
-                        .CrDr = TransactionNatureEnum.cBoth
+                        .CrDr = TransactionNatureEnum.Both
                         If .gBaseType(.AcNo) = BaseAccountTypeEnum.TermDepositAc Then
                             .DepositNumber = 1
                             .VoucherType = VoucherTypesEnum.RecPayId
@@ -160,7 +160,7 @@ Partial Public Class bDepositBooking
 
                             .Amount = CDec(mRows(mIndex2)("RefInstructionAmount"))
                             .BranchCode = mRRow("RefBranchCode")
-                            .CrDr = TransactionNatureEnum.cBoth
+                            .CrDr = TransactionNatureEnum.Both
                             If .gBaseType(.AcNo) = BaseAccountTypeEnum.TermDepositAc Then
                                 .DepositNumber = 1
                                 .VoucherType = VoucherTypesEnum.RecPayId
@@ -243,7 +243,7 @@ Partial Public Class bDepositBooking
                         .AcType = Val(Mid(.AcNo, 5, 3))
                         .Amount = mRefPayableSal
                         .BranchCode = CInt(mRRow("RefBranchCode"))
-                        .CrDr = TransactionNatureEnum.cBoth
+                        .CrDr = TransactionNatureEnum.Both
                         .ChequeNumber = 0
                         .ChequeAlpha = ""
                         .ChequeDate = pWorkingDate
@@ -286,7 +286,7 @@ Partial Public Class bDepositBooking
                     .Amount = mTotRefAmount
                     .BranchCode = CInt(mRRow("RefBranchCode"))
                     ' Only this entry is a plain debit; the entries above use cBoth.
-                    .CrDr = TransactionNatureEnum.cDebit
+                    .CrDr = TransactionNatureEnum.Debit
                     .ChequeNumber = 0
                     .ChequeAlpha = ""
                     .ChequeDate = pWorkingDate

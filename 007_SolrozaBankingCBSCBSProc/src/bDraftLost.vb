@@ -1614,9 +1614,9 @@ ExitProc:
                     .TrnDate = FetchWorkingDate(BranchCode)
                     .TrnType = Enums.EnumClass.TrnTypeEnum.eCredit
                     If DebitAcno = 0 Then
-                        .CrDr = Enums.EnumClass.TransactionNatureEnum.tnCash
+                        .CrDr = Enums.EnumClass.TransactionNatureEnum.Cash
                     Else
-                        .CrDr = Enums.EnumClass.TransactionNatureEnum.tnTransfer
+                        .CrDr = Enums.EnumClass.TransactionNatureEnum.Transfer
                     End If
                     .VoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.DailyTransactions
                     .VoucherType = Enums.EnumClass.VoucherTypesEnum.NormalTJV
@@ -1634,7 +1634,7 @@ ExitProc:
                             ' Each saved voucher appends "TrnAuto : AcNo   Amount" plus Cr or Dr
                             ' and a "|" to strVoucherStr. For example, voucher 57 on account
                             ' 101200000345 for 150 gives "57 : 101200000345   150Cr|".
-                            strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < Enums.EnumClass.TransactionNatureEnum.tnCashDebit, "Cr", "Dr") & "|"
+                            strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < Enums.EnumClass.TransactionNatureEnum.CashDebit, "Cr", "Dr") & "|"
                         Else
                             PostAcEntryForStopPayChg = False
                             GoTo ExitProc
@@ -1647,7 +1647,7 @@ ExitProc:
                         Else
                             .AcNo = DebitAcno
                             .DepositNumber = 0
-                            .CrDr = Enums.EnumClass.TransactionNatureEnum.tnTransferDebit
+                            .CrDr = Enums.EnumClass.TransactionNatureEnum.TransferDebit
                             If pChgNo = Enums.EnumCharges.ChargesEnum.chgStoppaymentIssue Then
                                 .Particulars = "Charges Against StopPayment of DD "
                             Else
@@ -1672,7 +1672,7 @@ ExitProc:
                             .ServiceTaxVoucherInfo = ""
                             If .IsValid Then
                                 If .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert) Then
-                                    strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < Enums.EnumClass.TransactionNatureEnum.tnCashDebit, "Cr", "Dr") & "|"
+                                    strVoucherStr = strVoucherStr & .TrnAuto & " : " & .AcNo & "   " & .Amount & IIf(.CrDr < Enums.EnumClass.TransactionNatureEnum.CashDebit, "Cr", "Dr") & "|"
                                 Else
                                     ErrorStr = ErrorStr & .ErrorStr
                                     PostAcEntryForStopPayChg = False

@@ -587,19 +587,19 @@ Partial Public Class bECSRBIFileDtl : Inherits BusinessCommon
                 oDailyTrans.Amount = Mamount
                 oDailyTrans.BranchCode = mBranchCode
                 If mCRDR = 22 Then
-                    oDailyTrans.CrDr = EnumClass.TransactionNatureEnum.Credit_ByCash
+                    oDailyTrans.CrDr = EnumClass.TransactionNatureEnum.CashCredit
                 Else
-                    oDailyTrans.CrDr = EnumClass.TransactionNatureEnum.Debit_ByTransfer
+                    oDailyTrans.CrDr = EnumClass.TransactionNatureEnum.TransferDebit
                 End If
                 oDailyTrans.AcType = oDailyTrans.Accounts.AcType
                 oDailyTrans.Amount = Mamount
                 oDailyTrans.TrnType = 9
                 If mCRDR = 22 Then
-                    oDailyTrans.CrDr = EnumClass.TransactionNatureEnum.Credit_ByCash
+                    oDailyTrans.CrDr = EnumClass.TransactionNatureEnum.CashCredit
                     oDailyTrans.TrnType = 9
                     oDailyTrans.Particulars = "ECS from " & mUserRefNo & ""
                 ElseIf mCRDR = 66 Then
-                    oDailyTrans.CrDr = EnumClass.TransactionNatureEnum.Debit_ByTransfer
+                    oDailyTrans.CrDr = EnumClass.TransactionNatureEnum.TransferDebit
                     oDailyTrans.TrnType = 9
                     oDailyTrans.Particulars = "ECS from " & mUserRefNo & ""
                 End If
@@ -690,9 +690,9 @@ Partial Public Class bECSRBIFileDtl : Inherits BusinessCommon
                 oDailyTrans.VoucherNumber = 1
                 ' The contra takes the side opposite the customer leg, so each pair balances.
                 If mCRDR = 66 Then
-                    oDailyTrans.CrDr = EnumClass.TransactionNatureEnum.Credit_ByCash
+                    oDailyTrans.CrDr = EnumClass.TransactionNatureEnum.CashCredit
                 Else
-                    oDailyTrans.CrDr = EnumClass.TransactionNatureEnum.Debit_ByTransfer
+                    oDailyTrans.CrDr = EnumClass.TransactionNatureEnum.TransferDebit
                 End If
                 oDailyTrans.TrnType = 9
                 oDailyTrans.AcType = 1
@@ -825,7 +825,7 @@ Partial Public Class bECSRBIFileDtl : Inherits BusinessCommon
             oDailyTrans.TrnDate = mWorkingdate
             oDailyTrans.Amount = Mamount
             oDailyTrans.BranchCode = mBranchCode
-            oDailyTrans.CrDr = EnumClass.TransactionNatureEnum.Debit_ByTransfer
+            oDailyTrans.CrDr = EnumClass.TransactionNatureEnum.TransferDebit
             oDailyTrans.AcType = oDailyTrans.Accounts.AcType
             oDailyTrans.Amount = Mamount
             oDailyTrans.TrnType = 15
@@ -878,7 +878,7 @@ Partial Public Class bECSRBIFileDtl : Inherits BusinessCommon
             End If
             oDailyTrans.VoucherNumber = 1
             oDailyTrans.TrnDate = mWorkingdate
-            oDailyTrans.CrDr = EnumClass.TransactionNatureEnum.Credit_ByCash
+            oDailyTrans.CrDr = EnumClass.TransactionNatureEnum.CashCredit
             oDailyTrans.TrnType = 3
             oDailyTrans.AcType = 1
             oDailyTrans.AcNo = mChgPLAcno
@@ -989,9 +989,9 @@ Partial Public Class bECSRBIFileDtl : Inherits BusinessCommon
             oDailyTrans.BranchCode = mBranchCode
             oDailyTrans.TrnType = 3
             If lstrECSTransCode = 22 Then
-                oDailyTrans.CrDr = EnumClass.TransactionNatureEnum.Credit_ByCash
+                oDailyTrans.CrDr = EnumClass.TransactionNatureEnum.CashCredit
             Else
-                oDailyTrans.CrDr = EnumClass.TransactionNatureEnum.Debit_ByTransfer
+                oDailyTrans.CrDr = EnumClass.TransactionNatureEnum.TransferDebit
             End If
 
             oDailyTrans.Particulars = "ECS Return GL Entry, Against Trans# " & lECSFileAuto & " Ref:" & lstrUserName
@@ -1012,9 +1012,9 @@ Partial Public Class bECSRBIFileDtl : Inherits BusinessCommon
             ' and type, so both legs carry the same amount and particulars.
             oDailyTrans.AcNo = mECSGLAcNo
             If lstrECSTransCode = 66 Then
-                oDailyTrans.CrDr = EnumClass.TransactionNatureEnum.Credit_ByCash
+                oDailyTrans.CrDr = EnumClass.TransactionNatureEnum.CashCredit
             Else
-                oDailyTrans.CrDr = EnumClass.TransactionNatureEnum.Debit_ByTransfer
+                oDailyTrans.CrDr = EnumClass.TransactionNatureEnum.TransferDebit
             End If
             oDailyTrans.TrnType = 3
             oDailyTrans.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)

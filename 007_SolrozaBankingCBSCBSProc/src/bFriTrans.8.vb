@@ -33,7 +33,7 @@ Partial Public Class bFriTrans
                                 BranchCode = dr("BranchCode")
                                 Acno = dr("HOAccountnumber")
                                 TrnType = 3
-                                CreditDebit = EnumClass.TransactionNatureEnum.Credited
+                                CreditDebit = EnumClass.TransactionNatureEnum.Credit
                                 ' Format rounds to two decimals before the Decimal conversion, so
                                 ' 1234.567 posts as 1234.57.
                                 Amount = Format(dr1("Balance"), "0.00")
@@ -43,7 +43,7 @@ Partial Public Class bFriTrans
                                 ' Particulars. Only the account and side change, so both legs
                                 ' carry the same amount.
                                 Acno = dr("hoacforinterbranch")
-                                CreditDebit = EnumClass.TransactionNatureEnum.Debited
+                                CreditDebit = EnumClass.TransactionNatureEnum.Debit
                                 DailyTransaction()
                                 ' Only for bank natures other than 12, 15 and 19, the same amount
                                 ' is also moved between the branch GL accounts under the
@@ -54,35 +54,35 @@ Partial Public Class bFriTrans
                                     BranchCode = dtHOAcNumber.Rows(0)("BranchCode")
                                     Acno = dr("BranchGLAcNo")
                                     TrnType = 3
-                                    CreditDebit = EnumClass.TransactionNatureEnum.Credited
+                                    CreditDebit = EnumClass.TransactionNatureEnum.Credit
                                     Amount = Format(dr1("Balance"), "0.00")
                                     Particulars = "Inter Branch GL A/c " & dr("BranchGLAcNo") & " Transfer to " & dtHOAcNumber.Rows(0)("BranchGLAcNo") & " For Branch " & BranchCode
                                     DailyTransaction()
                                     Acno = dtHOAcNumber.Rows(0)("BranchGLAcNo")
-                                    CreditDebit = EnumClass.TransactionNatureEnum.Debited
+                                    CreditDebit = EnumClass.TransactionNatureEnum.Debit
                                     DailyTransaction()
                                 End If
                             Else
                                 BranchCode = dr("BranchCode")
                                 Acno = dr("Hoacforinterbranch")
                                 TrnType = 3
-                                CreditDebit = EnumClass.TransactionNatureEnum.Credited
+                                CreditDebit = EnumClass.TransactionNatureEnum.Credit
                                 Amount = Format(Math.Abs(dr1("Balance")), "0.00")
                                 Particulars = "Inter Branch GL A/c " & dr("Hoacforinterbranch") & " Transfer to " & dr("HOAccountnumber") & " For Branch " & BranchCode
                                 DailyTransaction()
                                 Acno = dr("HOAccountnumber")
-                                CreditDebit = EnumClass.TransactionNatureEnum.Debited
+                                CreditDebit = EnumClass.TransactionNatureEnum.Debit
                                 DailyTransaction()
                                 If Not (GetBankNature = 12) And Not (GetBankNature = 19) And Not (GetBankNature = 15) Then
                                     BranchCode = dtHOAcNumber.Rows(0)("BranchCode")
                                     Acno = dtHOAcNumber.Rows(0)("BranchGLAcNo")
                                     TrnType = 3
-                                    CreditDebit = EnumClass.TransactionNatureEnum.Credited
+                                    CreditDebit = EnumClass.TransactionNatureEnum.Credit
                                     Amount = Format(Math.Abs(dr1("Balance")), "0.00")
                                     Particulars = "Inter Branch GL A/c " & dtHOAcNumber.Rows(0)("BranchGLAcNo") & " Transfer to " & dr("BranchGLAcNo") & " For Branch " & BranchCode
                                     DailyTransaction()
                                     Acno = dr("BranchGLAcNo")
-                                    CreditDebit = EnumClass.TransactionNatureEnum.Debited
+                                    CreditDebit = EnumClass.TransactionNatureEnum.Debit
                                     DailyTransaction()
                                 End If
                             End If
@@ -196,7 +196,7 @@ Partial Public Class bFriTrans
                         ' A positive balance is a gain: credit the nostro and debit the gain
                         ' account. A balance of -300 debits the nostro 300 and credits the loss
                         ' account 300.
-                        CreditDebit = IIf(decBaseBalance > 0, EnumClass.TransactionNatureEnum.Credited, EnumClass.TransactionNatureEnum.Debited)
+                        CreditDebit = IIf(decBaseBalance > 0, EnumClass.TransactionNatureEnum.Credit, EnumClass.TransactionNatureEnum.Debit)
                         ' Unlike the inter-branch postings, the amount is not rounded here.
                         Amount = Math.Abs(decBaseBalance)
                         Particulars = "FX Unrealized " & IIf(decBaseBalance > 0, " GAIN ", " LOSS ") & " For Branch " & BranchCode
@@ -204,7 +204,7 @@ Partial Public Class bFriTrans
                         SaveFriTransErrorLog("Complete First Voucher")
                         SaveFriTransErrorLog("Start Second Voucher")
                         Acno = IIf(decBaseBalance > 0, UnRealizedGainPLAC, UnRealizedLossPLAC)
-                        CreditDebit = IIf(decBaseBalance > 0, EnumClass.TransactionNatureEnum.Debited, EnumClass.TransactionNatureEnum.Credited)
+                        CreditDebit = IIf(decBaseBalance > 0, EnumClass.TransactionNatureEnum.Debit, EnumClass.TransactionNatureEnum.Credit)
                         Particulars = "FX Unrealized " & IIf(decBaseBalance > 0, " GAIN ", " LOSS ") & " For Branch " & BranchCode
                         DailyTransaction()
                         SaveFriTransErrorLog("Complete Second Voucher")
@@ -289,7 +289,7 @@ Partial Public Class bFriTrans
                     BranchCode = intBranchCode
                     Acno = BaseNostroAccount
                     TrnType = 3
-                    CreditDebit = IIf(decProfitloss > 0, EnumClass.TransactionNatureEnum.Credited, EnumClass.TransactionNatureEnum.Debited)
+                    CreditDebit = IIf(decProfitloss > 0, EnumClass.TransactionNatureEnum.Credit, EnumClass.TransactionNatureEnum.Debit)
                     Amount = Math.Abs(decProfitloss)
                     If vType <> 2 Then
                         vParticular = " For Ref No : " & dr.Item("Auto").ToString
@@ -321,7 +321,7 @@ Partial Public Class bFriTrans
                     ' The second leg mirrors the nostro leg. A gain is debited to the realized
                     ' gain account and a loss is credited to the realized loss account.
                     Acno = IIf(decProfitloss > 0, RealizedGainPLAC, RealizedLossPLAC)
-                    CreditDebit = IIf(decProfitloss > 0, EnumClass.TransactionNatureEnum.Debited, EnumClass.TransactionNatureEnum.Credited)
+                    CreditDebit = IIf(decProfitloss > 0, EnumClass.TransactionNatureEnum.Debit, EnumClass.TransactionNatureEnum.Credit)
                     DailyTransaction()
                     ' Rows with FxPolicyType 2 are not flagged here; their source deals are
                     ' flagged by id after the loop instead.

@@ -72,8 +72,8 @@ Partial Public Class bGuaranteeIssue
                 .AcNo = iBGCtrl.AssetAcNo
                 .BranchCode = BranchCode
                 .TrnDate = vTrnDate
-                .TrnType = EnumClass.TransactionTypeEnum.TrnTypeTransfer
-                .CrDr = EnumClass.TransactionNatureEnum.TrnNatureCredit
+                .TrnType = EnumClass.TransactionTypeEnum.Transfer
+                .CrDr = EnumClass.TransactionNatureEnum.Credit
                 .Particulars = " Contra for BG Invoke Against " & AcNo
                 .SystemGenerated = 1
                 .OperatorID = Me.InvokeOperator
@@ -120,8 +120,8 @@ Partial Public Class bGuaranteeIssue
                 .AcNo = iBGCtrl.LiabilityAcNo
                 .BranchCode = BranchCode
                 .TrnDate = vTrnDate
-                .TrnType = EnumClass.TransactionTypeEnum.TrnTypeTransfer
-                .CrDr = EnumClass.TransactionNatureEnum.TrnNatureDebit
+                .TrnType = EnumClass.TransactionTypeEnum.Transfer
+                .CrDr = EnumClass.TransactionNatureEnum.Debit
                 .Particulars = " Contra for BG Invoke Against " & AcNo
                 .SystemGenerated = 1
                 .OperatorID = Me.InvokeOperator
@@ -216,8 +216,8 @@ Partial Public Class bGuaranteeIssue
                 .AcNo = iBGCtrl.AssetAcNo
                 .BranchCode = BranchCode
                 .TrnDate = vTrnDate
-                .TrnType = EnumClass.TransactionTypeEnum.TrnTypeTransfer
-                .CrDr = EnumClass.TransactionNatureEnum.TrnNatureCredit
+                .TrnType = EnumClass.TransactionTypeEnum.Transfer
+                .CrDr = EnumClass.TransactionNatureEnum.Credit
                 .Particulars = " Contra for BG Revoke Against " & AcNo
                 .SystemGenerated = 1
                 .OperatorID = Me.RevokeOperator
@@ -259,8 +259,8 @@ Partial Public Class bGuaranteeIssue
                 .AcNo = iBGCtrl.LiabilityAcNo
                 .BranchCode = BranchCode
                 .TrnDate = vTrnDate
-                .TrnType = EnumClass.TransactionTypeEnum.TrnTypeTransfer
-                .CrDr = EnumClass.TransactionNatureEnum.TrnNatureDebit
+                .TrnType = EnumClass.TransactionTypeEnum.Transfer
+                .CrDr = EnumClass.TransactionNatureEnum.Debit
                 .Particulars = " Contra for BG Revoke Against " & AcNo
                 .SystemGenerated = 1
                 .OperatorID = Me.RevokeOperator

@@ -426,7 +426,7 @@ Public Class bGuaranteeMarginChange
                 ' here and nothing is posted; the same pair is posted by PassRecord with False.
                 ' The credit leg goes first so its batch and scroll numbers can be taken up by the
                 ' debit leg.
-                If Not VoucherGeneration(objDaily, BranchCode, mRefAccount, objAccounts.AcType, objAccounts.Ledger, objAccounts.CurrencyCode, mChrAmt, TransactionNatureEnum.CreditTrn, mNarration, EntryOpr, EntryNode, ErrorStr, mTDBatchNumber, mScrollId, True, AuthoNode) Then
+                If Not VoucherGeneration(objDaily, BranchCode, mRefAccount, objAccounts.AcType, objAccounts.Ledger, objAccounts.CurrencyCode, mChrAmt, TransactionNatureEnum.Credit, mNarration, EntryOpr, EntryNode, ErrorStr, mTDBatchNumber, mScrollId, True, AuthoNode) Then
                     InsertUpdateRecord = False
                     Exit Function
                 End If
@@ -438,7 +438,7 @@ Public Class bGuaranteeMarginChange
                     Exit Function  'Account Not On File
                 End If
                 objDaily = New bDailyTransactions
-                If Not VoucherGeneration(objDaily, BranchCode, mAmount, objAccounts.AcType, objAccounts.Ledger, objAccounts.CurrencyCode, mChrAmt, TransactionNatureEnum.DebitTrn, mNarration, EntryOpr, EntryNode, ErrorStr, mScrollId, mTDBatchNumber, True, AuthoNode) Then
+                If Not VoucherGeneration(objDaily, BranchCode, mAmount, objAccounts.AcType, objAccounts.Ledger, objAccounts.CurrencyCode, mChrAmt, TransactionNatureEnum.Debit, mNarration, EntryOpr, EntryNode, ErrorStr, mScrollId, mTDBatchNumber, True, AuthoNode) Then
                     InsertUpdateRecord = False
                     Exit Function
                 End If
@@ -496,7 +496,7 @@ Public Class bGuaranteeMarginChange
                     Exit Function  'Account Not On File
                 End If
                 objDaily = New bDailyTransactions
-                If Not VoucherGeneration(objDaily, BranchCode, mAmount, objAccounts.AcType, objAccounts.Ledger, objAccounts.CurrencyCode, mChrAmt, TransactionNatureEnum.CreditTrn, mNarration, EntryOpr, EntryNode, ErrorStr, mTDBatchNumber, mScrollId, True, AuthoNode) Then
+                If Not VoucherGeneration(objDaily, BranchCode, mAmount, objAccounts.AcType, objAccounts.Ledger, objAccounts.CurrencyCode, mChrAmt, TransactionNatureEnum.Credit, mNarration, EntryOpr, EntryNode, ErrorStr, mTDBatchNumber, mScrollId, True, AuthoNode) Then
                     InsertUpdateRecord = False
                     Exit Function
                 End If
@@ -508,7 +508,7 @@ Public Class bGuaranteeMarginChange
                     Exit Function  'Account Not On File
                 End If
                 objDaily = New bDailyTransactions
-                If Not VoucherGeneration(objDaily, BranchCode, mRefAccount, objAccounts.AcType, objAccounts.Ledger, objAccounts.CurrencyCode, mChrAmt, TransactionNatureEnum.DebitTrn, mNarration, EntryOpr, EntryNode, ErrorStr, mTDBatchNumber, mScrollId, True, AuthoNode) Then
+                If Not VoucherGeneration(objDaily, BranchCode, mRefAccount, objAccounts.AcType, objAccounts.Ledger, objAccounts.CurrencyCode, mChrAmt, TransactionNatureEnum.Debit, mNarration, EntryOpr, EntryNode, ErrorStr, mTDBatchNumber, mScrollId, True, AuthoNode) Then
                     InsertUpdateRecord = False
                     Exit Function
                 End If
@@ -661,7 +661,7 @@ Public Class bGuaranteeMarginChange
                         Exit Function 'Account Not On File
                     End If
                     objDaily = New bDailyTransactions
-                    If Not VoucherGeneration(objDaily, BranchCode, mRefAccount, objAccounts.AcType, objAccounts.Ledger, objAccounts.CurrencyCode, mChrAmt, TransactionNatureEnum.CreditTrn, mNarration, EntryOpr, EntryNode, ErrorStr, mTDBatchNumber, mScrollID, False, pAuthoNode) Then
+                    If Not VoucherGeneration(objDaily, BranchCode, mRefAccount, objAccounts.AcType, objAccounts.Ledger, objAccounts.CurrencyCode, mChrAmt, TransactionNatureEnum.Credit, mNarration, EntryOpr, EntryNode, ErrorStr, mTDBatchNumber, mScrollID, False, pAuthoNode) Then
                         Return False
                     End If
                   
@@ -672,7 +672,7 @@ Public Class bGuaranteeMarginChange
                         Exit Function  'Account Not On File
                     End If
                     objDaily = New bDailyTransactions
-                    If Not VoucherGeneration(objDaily, BranchCode, mAmount, objAccounts.AcType, objAccounts.Ledger, objAccounts.CurrencyCode, mChrAmt, TransactionNatureEnum.DebitTrn, mNarration, EntryOpr, EntryNode, ErrorStr, mTDBatchNumber, mScrollID, False, pAuthoNode) Then
+                    If Not VoucherGeneration(objDaily, BranchCode, mAmount, objAccounts.AcType, objAccounts.Ledger, objAccounts.CurrencyCode, mChrAmt, TransactionNatureEnum.Debit, mNarration, EntryOpr, EntryNode, ErrorStr, mTDBatchNumber, mScrollID, False, pAuthoNode) Then
                         Return False
                     End If
                 End If
@@ -704,7 +704,7 @@ Public Class bGuaranteeMarginChange
                         .BranchCode = BranchCode
                         .TrnDate = FetchWorkingDate(BranchCode)
                         .TrnType = TransactionTypesEnum.Transfer
-                        .CrDr = TransactionNatureEnum.CreditTrn
+                        .CrDr = TransactionNatureEnum.Credit
                         .Particulars = "Bank Guarantee Additional Chg For Ac No " & AcNo.ToString & " | " & "Guarantee Sr. No " & GuaranteeNo.ToString
                         .SystemGenerated = 1
                         .OperatorID = EntryOpr
@@ -736,7 +736,7 @@ Public Class bGuaranteeMarginChange
                         .BranchCode = BranchCode
                         .TrnDate = FetchWorkingDate(BranchCode)
                         .TrnType = TransactionTypesEnum.Transfer
-                        .CrDr = TransactionNatureEnum.DebitTrn
+                        .CrDr = TransactionNatureEnum.Debit
                         .Particulars = "Bank Guarantee Additional Chg For Ac No " & AcNo.ToString & " | " & "Guarantee Sr. No " & GuaranteeNo.ToString
                         .SystemGenerated = 1
                         .OperatorID = EntryOpr

@@ -176,7 +176,7 @@ Partial Public Class bibc
             mGlAmt = IIf(IsDBNull(pAmount), 0, pAmount)
             ' On cancellation the asset control GL is debited and the liability control GL is
             ' credited, both for pAmount, so the two legs balance.
-            mTransactionType = TransactionNatureEnum.DrDebit
+            mTransactionType = TransactionNatureEnum.Debit
             mRemarks = pRemarks
             If Not VoucherGeneration(objLCTran, pBranchId, mGlAcNumber, mGlAcType, mGlLedger, mGlAmt, mTransactionType, mRemarks, mOperatorId, mTerminalId, mErrorStr, mTDBatchNumber, mScrollID, mOnlyValidate) Then
                 Return False
@@ -188,7 +188,7 @@ Partial Public Class bibc
             mGlAcType = IIf(IsDBNull(mLcControlTable.Rows(0)("LiabilityType")), 0, mLcControlTable.Rows(0)("LiabilityType"))
             mGlLedger = IIf(IsDBNull(mLcControlTable.Rows(0)("LiabilityLedger")), 0, mLcControlTable.Rows(0)("LiabilityLedger"))
             mGlAmt = IIf(IsDBNull(pAmount), 0, pAmount)
-            mTransactionType = TransactionNatureEnum.CrCredit
+            mTransactionType = TransactionNatureEnum.Credit
             mRemarks = pRemarks
             If Not VoucherGeneration(objLCTran, pBranchId, mGlAcNumber, mGlAcType, mGlLedger, mGlAmt, mTransactionType, mRemarks, mOperatorId, mTerminalId, mErrorStr, mTDBatchNumber, mScrollID, mOnlyValidate) Then
                 Return False
@@ -245,7 +245,7 @@ Partial Public Class bibc
             mGlAmt = IIf(IsDBNull(pAmount), 0, pAmount)
             ' These directions are the opposite of CncellationVoucherPosting: the asset
             ' control GL is credited here and the liability control GL is debited.
-            mTransactionType = TransactionNatureEnum.CrCredit
+            mTransactionType = TransactionNatureEnum.Credit
             mRemarks = pRemarks
             If Not VoucherGeneration(objLCTran, pBranchId, mGlAcNumber, mGlAcType, mGlLedger, mGlAmt, mTransactionType, mRemarks, mOperatorId, mTerminalId, mErrorStr, mTDBatchNumber, mScrollID, mOnlyValidate) Then
                 Return False
@@ -257,7 +257,7 @@ Partial Public Class bibc
             mGlAmt = IIf(IsDBNull(pAmount), 0, pAmount)
             ' This leg reuses the batch and scroll set by the first leg, so both legs post as
             ' one pair.
-            mTransactionType = TransactionNatureEnum.DrDebit
+            mTransactionType = TransactionNatureEnum.Debit
             mRemarks = pRemarks
             If Not VoucherGeneration(objLCTran, pBranchId, mGlAcNumber, mGlAcType, mGlLedger, mGlAmt, mTransactionType, mRemarks, mOperatorId, mTerminalId, mErrorStr, mTDBatchNumber, mScrollID, mOnlyValidate) Then
                 Return False

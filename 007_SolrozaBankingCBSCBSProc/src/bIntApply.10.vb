@@ -377,7 +377,7 @@ Partial Public Class bIntApply
 
                                     If dsqlCmd Is Nothing Then dsqlCmd = New dDailytransactions
                                     dsqlCmd.InsertSBCATODEntry(pAutoNo, pBranchCode, pTrnDate, pAcno, .LimitNumber,
-                                            .CustCreditLineNo, pOpr, pEntryNode, TransactionNature.Credit, 1)
+                                            .CustCreditLineNo, pOpr, pEntryNode, TransactionNatureEnum.Credit, 1)
                                 End If
                             End With
                         End If

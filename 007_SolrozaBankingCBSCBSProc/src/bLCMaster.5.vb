@@ -17,8 +17,8 @@ Partial Public Class bLCMaster
         Dim mLcControlTable As DataTable
         Dim drLC As DataRow = pLCTable.Rows(0)
         Dim mAmount As Double
-        Dim mAssetCrDr As TransactionNatureEnum = TransactionNatureEnum.DrDebit
-        Dim mLiabilityCrDr As TransactionNatureEnum = TransactionNatureEnum.CrCredit
+        Dim mAssetCrDr As TransactionNatureEnum = TransactionNatureEnum.Debit
+        Dim mLiabilityCrDr As TransactionNatureEnum = TransactionNatureEnum.Credit
         Dim mRemarks As String
         Dim mTDBatchNumber As Integer
         Dim mScrollID As Integer
@@ -36,8 +36,8 @@ Partial Public Class bLCMaster
             If mAmount = 0 Then Return True
             If mAmount < 0 Then
                 mAmount = -mAmount
-                mAssetCrDr = TransactionNatureEnum.CrCredit
-                mLiabilityCrDr = TransactionNatureEnum.DrDebit
+                mAssetCrDr = TransactionNatureEnum.Credit
+                mLiabilityCrDr = TransactionNatureEnum.Debit
             End If
             mRemarks = "LC No. " & drLC("LCNo")
             mLcControlTable = objLCMasterData.GetLcControl(drLC("CurrencyCode") & "")
@@ -76,7 +76,7 @@ Partial Public Class bLCMaster
                 .BranchCode = pBranchId
                 .CrDr = mCrDrType
                 .AcType = mAcType
-                .TrnType = TransactionTypesEnum.ClgTransaction
+                .TrnType = TransactionTypesEnum.Clearing
                 .Particulars = mParticulars
                 .EntryNode = mTerminalId
                 .Authorised = TrueFalseEnum.Yes

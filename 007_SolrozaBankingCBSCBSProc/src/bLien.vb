@@ -1570,7 +1570,7 @@ Public Class bLien
                     .Amount = NotingCharges
                     .Particulars = "Lien Noting Charges"
                     .TrnType = 15
-                    .CrDr = TransactionNatureEnum.fcmcredit
+                    .CrDr = TransactionNatureEnum.Credit
                     .TrnProcessType = TransProcessEnum.BankProcess
                     .SystemGenerated = 1
                     .EntryNode = NodeID
@@ -1580,7 +1580,7 @@ Public Class bLien
                     lblnRet = .InsertUpdateRecord(DataUpdateEnum.Insert)
                     .TrnAuto = 0
                     .AcNo = AnsVal
-                    .CrDr = TransactionNatureEnum.fcmdebit
+                    .CrDr = TransactionNatureEnum.Debit
                     .Particulars = "Lien Noting PL Charges"
                     .TrnProcessType = TransProcessEnum.BankProcess
                     .SystemGenerated = 1

@@ -1384,7 +1384,7 @@ Public Class bLocker
             POBO.Amount = mRentApprAmt
             POBO.TrnDate = pWorkingDate
             POBO.ChequeDate = pWorkingDate
-            POBO.CrDr = TransactionNatureEnum.eDebit
+            POBO.CrDr = TransactionNatureEnum.Debit
             POBO.TrnType = 3
             POBO.Particulars = "Locker Rent Appropriation GL Voucher For A/c " & Acno & "  (" & LockerType & "-" & LockerNumber & ")"
             POBO.VoucherTakenFrom = ModuleTypesEnum.Locker
@@ -1432,7 +1432,7 @@ Public Class bLocker
             End If
 
             POBO.AcNo = dblPLAc
-            POBO.CrDr = TransactionNatureEnum.eCredit
+            POBO.CrDr = TransactionNatureEnum.Credit
             POBO.TrnType = 3
             POBO.Particulars = "Locker Rent Appropriation PL Voucher For A/c " & Acno & "  (" & LockerType & "-" & LockerNumber & ")"
 
@@ -1443,7 +1443,7 @@ Public Class bLocker
                 POBO.Amount = D_Service
 
                 POBO.AcNo = mRefAcno
-                POBO.CrDr = TransactionNatureEnum.eDebit
+                POBO.CrDr = TransactionNatureEnum.Debit
                 POBO.TrnType = 3
                 ' TrnAuto is whatever the preceding PL save left on POBO, so this line must follow
                 ' that save.

@@ -514,7 +514,7 @@ Public Class bLockerOperationCharges
 
             ' Vouchers are dated with the head office working date, not with TrnDate.
             mTrnDate = gWorkingDateOfHO()
-            If CrDr = TransactionNatureEnum.DebitNature Then
+            If CrDr = TransactionNatureEnum.Debit Then
                 objAc = New bAccountMaster
                 objAc.GetRecord(DebitAcno, True)
                 mRevAc = objAc.WithdrawableFund
@@ -551,11 +551,11 @@ Public Class bLockerOperationCharges
                     ' When the customer account is debited, the income account receives a transfer
                     ' credit. Otherwise it receives a cash credit and no customer voucher is
                     ' raised.
-                    If CrDr = TransactionNatureEnum.DebitNature Then
-                        .CrDr = TransactionNatureEnum.CreditNature
+                    If CrDr = TransactionNatureEnum.Debit Then
+                        .CrDr = TransactionNatureEnum.Credit
                         .TrnType = 3
                     Else
-                        .CrDr = TransactionNatureEnum.CashCreditNature
+                        .CrDr = TransactionNatureEnum.CashCredit
                         .TrnType = 1
                     End If
                     .VoucherType = VoucherTypesEnum.Transfer
@@ -589,13 +589,13 @@ Public Class bLockerOperationCharges
                         DailyTrnTDBatchId = .TDBatchNumber
                     End If
 
-                    If CrDr = TransactionNatureEnum.DebitNature Then
+                    If CrDr = TransactionNatureEnum.Debit Then
 
                         ' The same voucher object is reused for the customer side. Only the
                         ' account, nature, particulars and cheque details change, so amount, date,
                         ' branch and authorisation fields carry over from the credit.
                         .AcNo = DebitAcno
-                        .CrDr = TransactionNatureEnum.DebitNature
+                        .CrDr = TransactionNatureEnum.Debit
                         .Particulars = Particulars
                         ' Service tax details stay with the income-account credit only.
                         .ServiceTaxVoucherInfo = ""

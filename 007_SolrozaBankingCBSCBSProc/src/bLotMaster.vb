@@ -445,7 +445,7 @@ Public Class bLotMaster
                                         .BranchCode = lgLoginServiceBr
                                         .TrnDate = LotSendFromBrWkngDate
                                         .Amount = Val(lgBrAmts(i))
-                                        .CrDr = DETransactionNatureEnum.geTrnNatureDr
+                                        .CrDr = TransactionNatureEnum.Debit
                                         .TrnType = DETransactionTypeEnum.getTrnTypeTransfer
                                         .Authorised = DETransactionAuthorisationEnum.getTrnAuthorisationAllowed
                                         .OperatorID = iUser
@@ -468,7 +468,7 @@ Public Class bLotMaster
                                         .BranchCode = lgLoginServiceBr
                                         .TrnDate = LotSendFromBrWkngDate
                                         .Amount = Val(lgBrAmts(i))
-                                        .CrDr = DETransactionNatureEnum.geTrnNatureCr
+                                        .CrDr = TransactionNatureEnum.Credit
                                         .TrnType = DETransactionTypeEnum.getTrnTypeTransfer
                                         .Authorised = DETransactionAuthorisationEnum.getTrnAuthorisationAllowed
                                         .OperatorID = iUser
@@ -749,7 +749,7 @@ Public Class bLotMaster
                                     .BranchCode = lgLoginServiceBr
                                     .TrnDate = LotWorkingDate
                                     .Amount = MyBranch_AmtColl(i).cAmt
-                                    .CrDr = DETransactionNatureEnum.geTrnNatureDr
+                                    .CrDr = TransactionNatureEnum.Debit
                                     .TrnType = DETransactionTypeEnum.getTrnTypeTransfer
                                     .Authorised = DETransactionAuthorisationEnum.getTrnAuthorisationAllowed
                                     .OperatorID = iUser
@@ -768,7 +768,7 @@ Public Class bLotMaster
                                     .BranchCode = lgLoginServiceBr
                                     .TrnDate = LotWorkingDate
                                     .Amount = MyBranch_AmtColl(i).cAmt
-                                    .CrDr = DETransactionNatureEnum.geTrnNatureCr
+                                    .CrDr = TransactionNatureEnum.Credit
                                     .TrnType = DETransactionTypeEnum.getTrnTypeTransfer
                                     .Authorised = DETransactionAuthorisationEnum.getTrnAuthorisationAllowed
                                     .OperatorID = iUser
@@ -894,7 +894,7 @@ Public Class bLotMaster
                                         .BranchCode = pBranchId
                                         .TrnDate = LotSendFromBrWkngDate
                                         .Amount = Val(lgBrAmts(i))
-                                        .CrDr = DETransactionNatureEnum.geTrnNatureDr
+                                        .CrDr = TransactionNatureEnum.Debit
                                         .TrnType = DETransactionTypeEnum.getTrnTypeTransfer
                                         .Particulars = "Lots Send To Service Branch,Clg Type# " & i
                                         .Authorised = DETransactionAuthorisationEnum.getTrnAuthorisationAllowed
@@ -919,7 +919,7 @@ Public Class bLotMaster
                                         .BranchCode = pBranchId
                                         .TrnDate = LotSendFromBrWkngDate
                                         .Amount = Val(lgBrAmts(i))
-                                        .CrDr = DETransactionNatureEnum.geTrnNatureCr
+                                        .CrDr = TransactionNatureEnum.Credit
                                         .TrnType = DETransactionTypeEnum.getTrnTypeTransfer
                                         .Particulars = "Lots Send To Service Branch,Clg Type# " & i
                                         .Authorised = DETransactionAuthorisationEnum.getTrnAuthorisationAllowed

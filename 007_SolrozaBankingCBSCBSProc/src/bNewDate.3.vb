@@ -115,7 +115,7 @@ Partial Public Class bNewDate
                                 BranchCode = CInt(rsMain.Rows(intCount)!BranchCode)
                                 AcNo = objDaily.Accounts.DepositMaster.Acno
                                 DepositNumber = objDaily.Accounts.DepositMaster.DepositNumber
-                                CreditDebit = EnumClass.TransactionNatureEnum.DebitTransaction
+                                CreditDebit = EnumClass.TransactionNatureEnum.Debit
                                 TrnType = vbTransferWithin
 
                                 If CaseType = "D" Then
@@ -209,7 +209,7 @@ Partial Public Class bNewDate
                                 AcNo = bLien.LienForAccount
                                 BranchCode = gBranchCode(bLien.LienForAccount)
                                 DepositNumber = 0
-                                CreditDebit = EnumClass.TransactionNatureEnum.CreditTransaction
+                                CreditDebit = EnumClass.TransactionNatureEnum.Credit
                                 TrnType = vbTransferWithin
                                 Particulars = "Payment from " & objDaily.Accounts.DepositMaster.Acno & "/" & CStr(objDaily.Accounts.DepositMaster.DepositNumber)
 
@@ -437,7 +437,7 @@ Partial Public Class bNewDate
                     If .GetRecord(rsMain.Rows(pRowNo)!TDLinkAccount, DepositNumber, 0, 0, True, True) Then
                         AcNo = rsMain.Rows(pRowNo)!TDLinkAccount
                         BranchCode = gBranchCode(rsMain.Rows(pRowNo)!TDLinkAccount)
-                        CreditDebit = EnumClass.TransactionNatureEnum.CreditTransaction
+                        CreditDebit = EnumClass.TransactionNatureEnum.Credit
                         TrnType = vbTransferWithin
                         Particulars = "Balance Trf From " & rsMain.Rows(pRowNo)!AcNo
                         LedgerNumber = objDaily.Accounts.Ledger
@@ -448,7 +448,7 @@ Partial Public Class bNewDate
                     If .GetRecord(rsMain.Rows(pRowNo)!AcNo, Nothing, 0, 0, True, True) Then
                         AcNo = rsMain.Rows(pRowNo)!AcNo
                         BranchCode = gBranchCode(rsMain.Rows(pRowNo)!AcNo)
-                        CreditDebit = EnumClass.TransactionNatureEnum.DebitTransaction
+                        CreditDebit = EnumClass.TransactionNatureEnum.Debit
                         TrnType = vbTransferWithin
                         'Amount : Balance amount to be carried to tdlinked a/c
                         LedgerNumber = .Ledger
@@ -563,7 +563,7 @@ Partial Public Class bNewDate
                                                         Amount = deciSweepCharges
                                                         AcNo = .Rows(intCount)!AcNo
                                                         BranchCode = gBranchCode(.Rows(intCount)!AcNo)
-                                                        CreditDebit = EnumClass.TransactionNatureEnum.DebitTransaction
+                                                        CreditDebit = EnumClass.TransactionNatureEnum.Debit
                                                         TrnType = vbTransferWithin
                                                         Particulars = "Sweep charges "
                                                         LedgerNumber = objDaily.Accounts.Ledger
@@ -571,7 +571,7 @@ Partial Public Class bNewDate
                                                         If DailyTransaction(True) Then
                                                             If objDaily.Accounts.GetRecord(dblSweepTo, Nothing, 0, 0, True, True) Then
                                                                 AcNo = dblSweepTo
-                                                                CreditDebit = EnumClass.TransactionNatureEnum.CreditTransaction
+                                                                CreditDebit = EnumClass.TransactionNatureEnum.Credit
                                                                 TrnType = vbTransferWithin
                                                                 LedgerNumber = objDaily.Accounts.Ledger
                                                                 Particulars = "Sweep charges from " & .Rows(intCount)!AcNo

@@ -431,7 +431,7 @@ Partial Public Class bNpaCal
                     If pIsRevVch = True Then
                         .CrDr = TransactionNatureEnum.Debit
                     End If
-                    .TrnType = TransactionTypeEnum.GLTransactions
+                    .TrnType = TransactionTypeEnum.GL
                     .Amount = pdecPartyBalance
                     .AcType = gAccountType(.AcNo)
                     If pIsRevVch = True Then
@@ -477,7 +477,7 @@ Partial Public Class bNpaCal
                     If pIsRevVch = True Then
                         .CrDr = TransactionNatureEnum.Debit
                     End If
-                    .TrnType = TransactionTypeEnum.GLTransactions
+                    .TrnType = TransactionTypeEnum.GL
                     .Amount = pPrinProvAmt
                     .AcType = gAccountType(.AcNo)
                     If pIsRevVch = True Then

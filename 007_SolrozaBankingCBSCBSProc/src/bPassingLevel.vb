@@ -80,17 +80,17 @@ Partial Public Class bPassingLevel
     Public ReadOnly Property Item(ByVal CrDr As TransactionNatureEnum, Optional ByVal IsInterBranch As Boolean = False) As Decimal
         Get
             Select Case CrDr
-                Case TransactionNatureEnum.Withdrawal, TransactionNatureEnum.Debit, TransactionNatureEnum.DebitCash, TransactionNatureEnum.TrnNatureCashDebit
+                Case TransactionNatureEnum.Withdrawal, TransactionNatureEnum.Debit, TransactionNatureEnum.CashDebit, TransactionNatureEnum.CashDebit
                     Return IIf(IsInterBranch, mvarIBDebitCash, mvarDebitCash)
-                Case TransactionNatureEnum.ChequeWithdrawal, TransactionNatureEnum.DebitClearing, TransactionNatureEnum.ClearingDebit, TransactionNatureEnum.TrnNatureClearingDebit
+                Case TransactionNatureEnum.ChequeWithdrawal, TransactionNatureEnum.ClearingDebit, TransactionNatureEnum.ClearingDebit, TransactionNatureEnum.ClearingDebit
                     Return IIf(IsInterBranch, mvarIBDebitClearing, mvarDebitClearing)
-                Case TransactionNatureEnum.TransferDebit, TransactionNatureEnum.DebitTransfer
+                Case TransactionNatureEnum.TransferDebit, TransactionNatureEnum.TransferDebit
                     Return IIf(IsInterBranch, mvarIBDebitTransfer, mvarDebitTransfer)
-                Case TransactionNatureEnum.Deposit, TransactionNatureEnum.Credit, TransactionNatureEnum.CreditCash, TransactionNatureEnum.TrnNatureCashCredit
+                Case TransactionNatureEnum.Deposit, TransactionNatureEnum.Credit, TransactionNatureEnum.CashCredit, TransactionNatureEnum.CashCredit
                     Return IIf(IsInterBranch, mvarIBCreditCash, mvarCreditCash)
-                Case TransactionNatureEnum.ChequeDeposit, TransactionNatureEnum.CreditClearing, TransactionNatureEnum.ClearingCredit, TransactionNatureEnum.TrnNatureClearingCredit
+                Case TransactionNatureEnum.ChequeDeposit, TransactionNatureEnum.ClearingCredit, TransactionNatureEnum.ClearingCredit, TransactionNatureEnum.ClearingCredit
                     Return IIf(IsInterBranch, mvarIBCreditClearing, mvarCreditClearing)
-                Case TransactionNatureEnum.TransferCredit, TransactionNatureEnum.CreditTransfer, TransactionNatureEnum.TrnNatureTransferCredit
+                Case TransactionNatureEnum.TransferCredit, TransactionNatureEnum.TransferCredit, TransactionNatureEnum.TrnNatureTransferCredit
                     Return IIf(IsInterBranch, mvarIBCreditTransfer, mvarCreditTransfer)
                 Case Else
                     Return 0
@@ -317,7 +317,7 @@ Partial Public Class bPassingLevel
     Default Public ReadOnly Property PassingLimit(ByVal tOption As TransactionNatureEnum, Optional ByVal blnIsInterBr As Boolean = False) As Object
         Get
             Select Case tOption
-                Case TransactionNatureEnum.tNatureCashWithdrawal
+                Case TransactionNatureEnum.CashWithdrawal
                     If blnIsInterBr Then : PassingLimit = mvarIBCreditCash
                     Else : PassingLimit = mvarCreditCash
                     End If
@@ -328,13 +328,13 @@ Partial Public Class bPassingLevel
                     End If
 
 
-                Case TransactionNatureEnum.tNatureCreditTransfer
+                Case TransactionNatureEnum.TransferCredit
                     If blnIsInterBr Then : PassingLimit = mvarIBCreditTransfer
                     Else : PassingLimit = mvarCreditTransfer
                     End If
 
 
-                Case TransactionNatureEnum.tNatureCashDeposit
+                Case TransactionNatureEnum.CashDeposit
                     If blnIsInterBr Then : PassingLimit = mvarIBDebitCash
                     Else : PassingLimit = mvarDebitCash
                     End If
@@ -345,7 +345,7 @@ Partial Public Class bPassingLevel
                     End If
 
 
-                Case TransactionNatureEnum.tNatureDebitTransfer
+                Case TransactionNatureEnum.TransferDebit
                     If blnIsInterBr Then : PassingLimit = mvarIBDebitTransfer
                     Else : PassingLimit = mvarDebitTransfer
                     End If

@@ -1379,7 +1379,7 @@ Public Class bRTGSOutTransactions
                 .BranchCode = mvarBranchCode
                 .TrnDate = mvarTrnDate
                 .AcNo = mvarDrAcno
-                .CrDr = TransactionNatureEnum.Dr_3
+                .CrDr = TransactionNatureEnum.Debit
                 .TrnType = 5
                 .Amount = mvarTransAmount
                 If GetBankNature = BankProcessInEnum.CBSInd2_11 Then
@@ -1490,7 +1490,7 @@ Last:
                 With objT
                     .BranchCode = lgBranchId
                     .AcNo = dblPLAc
-                    .CrDr = TransactionNatureEnum.Dr_3
+                    .CrDr = TransactionNatureEnum.Debit
                     .Amount = crChgAmt
                     .TrnType = 15
                     .BranchCode = lgBranchId

@@ -57,10 +57,10 @@ Partial Public Class bRemitTransaction : Inherits BusinessCommon
                     ' With no debit account the charge is taken as cash and only this one leg is
                     ' posted. Otherwise it is a transfer, and the party leg below follows.
                     If DebitAcno = 0 Then
-                        .CrDr = TransactionNatureEnum.Cr
+                        .CrDr = TransactionNatureEnum.Credit
                         .TrnType = TransActionTypeEnum.Cash
                     Else
-                        .CrDr = TransactionNatureEnum.Dr
+                        .CrDr = TransactionNatureEnum.Debit
                         .TrnType = TransActionTypeEnum.Transfer
                     End If
                     .TokenID = TokenNo

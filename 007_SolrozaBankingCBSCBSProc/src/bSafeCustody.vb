@@ -712,7 +712,7 @@ Public Class bSafeCustody
                     .TrnDate = ldtmWorkingDate
                     .Amount = Me.Charges
                     .CrDr = 6
-                    .TrnType = TransactionTypeEnum.CashTrans
+                    .TrnType = TransactionTypeEnum.CASH
                     ' The approving supervisor is recorded as both operator and supervisor of the
                     ' vouchers.
                     .OperatorID = Me.Supervisor

@@ -655,7 +655,7 @@ Public Class bStaffSalary
                                 ErrorStr = ErrorStr + GetBusinessMessage(BusinessResource.TransResource, "Trn0023") & "|"
                                 Return False
                             Case AccountStatusEnum.StopPayment
-                                If objDaily.CrDr = TransactionNatureEnum.WithdrawalByTransfer Or objDaily.CrDr = TransactionNatureEnum.ClearingDr Then
+                                If objDaily.CrDr = TransactionNatureEnum.WithdrawalByTransfer Or objDaily.CrDr = TransactionNatureEnum.ClearingDebit Then
                                     ErrorStr = ErrorStr + GetBusinessMessage(BusinessResource.TransResource, "Trn0024") & "|"
                                     Return False
                                 End If
@@ -667,7 +667,7 @@ Public Class bStaffSalary
                     ' Covers every nature valued at or above WithdrawalByCash. Reordering
                     ' TransactionNatureEnum changes which postings reach the call-back, NPA,
                     ' insolvency, balance and cheque checks.
-                    If objDaily.CrDr >= TransactionNatureEnum.WithdrawalByCash Then
+                    If objDaily.CrDr >= TransactionNatureEnum.CashWithdrawal Then
                         If Not dt.Rows(0).IsNull("CallBackStatus") Then
                             If dt.Rows(0)("CallBackStatus") = 1 Then
                                 ErrorStr = ErrorStr + GetBusinessMessage(BusinessResource.TransResource, "Trn0025") & "|"
@@ -729,7 +729,7 @@ Public Class bStaffSalary
                                 End If
                             End If
 
-                            If objDaily.CrDr >= TransactionNatureEnum.WithdrawalByCash Then
+                            If objDaily.CrDr >= TransactionNatureEnum.CashWithdrawal Then
                                 If Not dt.Rows(0).IsNull("IsNPA") Then
                                     If dt.Rows(0)("IsNPA") = 1 Then
                                         ErrorStr = ErrorStr + GetBusinessMessage(BusinessResource.TransResource, "Trn0342") & "|"
@@ -861,7 +861,7 @@ Public Class bStaffSalary
                             End If
                         End If
                 End Select
-                If objDaily.CrDr >= TransactionNatureEnum.WithdrawalByCash And _
+                If objDaily.CrDr >= TransactionNatureEnum.CashWithdrawal And _
                 (dt.Rows(0)("BaseType") = BaseTypeEnum.DepositLoan _
                 Or dt.Rows(0)("BaseType") = BaseTypeEnum.CustomerAccounts _
                 Or dt.Rows(0)("BaseType") = BaseTypeEnum.NonCustomerAccounts _
@@ -910,7 +910,7 @@ Public Class bStaffSalary
                 ' Applies only to credit natures. A Pukla voucher may credit only a Pukla account,
                 ' and inter-branch withdrawal vouchers may not credit one.
                 Select Case objDaily.CrDr
-                    Case TransactionNatureEnum.DepositByCash, TransactionNatureEnum.DepositByTransfer, TransactionNatureEnum.ClearingCr
+                    Case TransactionNatureEnum.CashDeposit, TransactionNatureEnum.DepositByTransfer, TransactionNatureEnum.ClearingCredit
                         Select Case objDaily.VoucherType
                             Case VoucherTypesEnum.PuklaVoucher
                                 If dt.Rows(0)("BaseType") <> BaseTypeEnum.PuklaAccounts Then

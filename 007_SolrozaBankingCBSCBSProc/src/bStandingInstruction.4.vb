@@ -471,7 +471,7 @@ Partial Public Class bStandingInstruction : Inherits BusinessCommon
                             With oTrans
                                 .TrnAuto = 0
                                 .Amount = CreationCharges
-                                .CrDr = TransactionNatureEnum.IsDebit
+                                .CrDr = TransactionNatureEnum.Debit
                                 .Particulars = "SI Creation Charges Against SI No " & Code
                                 .AcNo = DebitAcno
                                 .TrnType = TransFieldTypeEnum.TrnTypeSICharges
@@ -497,7 +497,7 @@ Partial Public Class bStandingInstruction : Inherits BusinessCommon
                                 With oNewTrans
                                     .TrnAuto = 0
                                     .Amount = CreationCharges
-                                    .CrDr = TransactionNatureEnum.IsCredit
+                                    .CrDr = TransactionNatureEnum.Credit
                                     .Particulars = "SI Creation Charges Against SI No " & Code
                                     .AcNo = SIChgPLAcNo
                                     .TrnType = TransFieldTypeEnum.TrnTypeSICharges
@@ -556,7 +556,7 @@ Partial Public Class bStandingInstruction : Inherits BusinessCommon
                                 obj4.TrnType = TransFieldTypeEnum.TrnTypeCharges
                                 obj4.TrnDate = FetchWorkingDate(BranchCode)
                                 obj4.LedgerNumber = obj4.Accounts.Ledger
-                                obj4.CrDr = TransactionNatureEnum.IsDebit
+                                obj4.CrDr = TransactionNatureEnum.Debit
                                 obj4.Particulars = "SI Creation Charges Against SI No " & Code
                                 obj4.VoucherType = VoucherTypesEnum.eTransferVoucher
                                 obj4.VoucherTakenFrom = ModuleTypesEnum.eSICreationCharges
@@ -583,7 +583,7 @@ Partial Public Class bStandingInstruction : Inherits BusinessCommon
                                 obj4.BranchCode = dr("BranchCode")
                                 obj4.AcType = gAccountType(SIChgPLAcNo)
                                 obj4.LedgerNumber = obj4.Accounts.Ledger
-                                obj4.CrDr = TransactionNatureEnum.IsCredit
+                                obj4.CrDr = TransactionNatureEnum.Credit
                                 obj4.Particulars = "SI Creation Charges Against SI No " & Code
                                 obj4.TrnType = TransFieldTypeEnum.TrnTypeCharges
 

@@ -393,7 +393,7 @@ Partial Public Class bStandingInstruction
                                 objDailyTransactions.DepositNumber = cnt
                                 objDailyTransactions.AcType = gAccountType(oRow("DebitAcno"))
                                 objDailyTransactions.LedgerNumber = objDailyTransactions.Accounts.Ledger
-                                objDailyTransactions.CrDr = EnumClass.TransactionNatureEnum.SIDebit
+                                objDailyTransactions.CrDr = EnumClass.TransactionNatureEnum.Debit
                                 objDailyTransactions.Particulars = "SI No : " & oRow("Code") & " " & oRow("DebitParticulars")
                                 objDailyTransactions.CurrencyCode = objDailyTransactions.Accounts.CurrencyCode
                                 objDailyTransactions.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
@@ -421,7 +421,7 @@ Partial Public Class bStandingInstruction
                                             objDailyTransactions.AcType = gAccountType(oRow("CreditAcno"))
                                             objDailyTransactions.DepositNumber = oRow("DepositNumber")
                                             objDailyTransactions.LedgerNumber = objDailyTransactions.Accounts.Ledger
-                                            objDailyTransactions.CrDr = EnumClass.TransactionNatureEnum.SICredit
+                                            objDailyTransactions.CrDr = EnumClass.TransactionNatureEnum.Credit
                                             objDailyTransactions.Particulars = "SI No : " & oRow("Code") & " " & oRow("CreditParticulars")
                                             objDailyTransactions.CurrencyCode = objDailyTransactions.Accounts.CurrencyCode
                                             objDailyTransactions.TrnType = EnumTransactionType.Withdrawal
@@ -559,7 +559,7 @@ Partial Public Class bStandingInstruction
                                             objDailyTransactions.AcType = gAccountType(oRow("CreditAcno"))
                                             objDailyTransactions.DepositNumber = 0
                                             objDailyTransactions.LedgerNumber = objDailyTransactions.Accounts.Ledger
-                                            objDailyTransactions.CrDr = EnumClass.TransactionNatureEnum.SICredit
+                                            objDailyTransactions.CrDr = EnumClass.TransactionNatureEnum.Credit
                                             objDailyTransactions.Particulars = "SI No.: " & oRow("Code") & " Locker No.: " & oRow("CreditAcno") & " " & oRow("CreditParticulars")
                                             With objDailyTransactions.LockerDetails
                                                 .Acno = CDbl(oRow("CreditAcno"))
@@ -621,7 +621,7 @@ Partial Public Class bStandingInstruction
                                         rlata = EnumClass.RemittanceParam.HeadOfficeAccount
                                     End If
                                     If objRemParam.GetRecord(0, rlata, oRow("CreditAcno")) Then
-                                        objDailyTransactions.CrDr = EnumClass.TransactionNatureEnum.SICredit
+                                        objDailyTransactions.CrDr = EnumClass.TransactionNatureEnum.Credit
                                         objDailyTransactions.Particulars = "SI No.: " & oRow("Code") & " " & oRow("CreditParticulars")
 
                                         objDailyTransactions.RemitDetails.RemBranchCode = Val(oRow("RemBranchCode") & "")
@@ -741,7 +741,7 @@ Partial Public Class bStandingInstruction
                                         objDailyTransactions.TrnType = EnumTransactionType.Withdrawal
                                         objDailyTransactions.AcType = gAccountType(oRow("DebitAcno"))
                                         objDailyTransactions.LedgerNumber = objDailyTransactions.Accounts.Ledger
-                                        objDailyTransactions.CrDr = EnumClass.TransactionNatureEnum.SIDebit
+                                        objDailyTransactions.CrDr = EnumClass.TransactionNatureEnum.Debit
                                         objDailyTransactions.Particulars = "SI No.: " & oRow("Code") & " SI Charges"
                                         ' The authorisation and process fields are set again
                                         ' because the loan path above may have left them as
@@ -779,7 +779,7 @@ Partial Public Class bStandingInstruction
                                         objDailyTransactions.AcType = gAccountType(intBMAcntNo)
                                         objDailyTransactions.TrnType = EnumTransactionType.Withdrawal
                                         objDailyTransactions.LedgerNumber = objDailyTransactions.Accounts.Ledger
-                                        objDailyTransactions.CrDr = EnumClass.TransactionNatureEnum.SICredit
+                                        objDailyTransactions.CrDr = EnumClass.TransactionNatureEnum.Credit
                                         objDailyTransactions.Particulars = "SI No.: " & oRow("Code") & " SI Charges"
                                         objDailyTransactions.Authorised = AuthorisedEnum.Authorised
                                         objDailyTransactions.AuthorisationTime = Now
@@ -865,7 +865,7 @@ EndLoop:
                             objDailyTransactions.AcType = gAccountType(oRow("DebitAcno"))
                             objDailyTransactions.TrnType = EnumTransactionType.Withdrawal
                             objDailyTransactions.LedgerNumber = objDailyTransactions.Accounts.Ledger
-                            objDailyTransactions.CrDr = EnumClass.TransactionNatureEnum.SIDebit
+                            objDailyTransactions.CrDr = EnumClass.TransactionNatureEnum.Debit
                             objDailyTransactions.Particulars = "SI No.: " & oRow("Code") & " SI Unexecution Charges"
                             objDailyTransactions.VoucherType = EnumClass.VoucherTypesEnum.PAYMENT
                             objDailyTransactions.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
@@ -877,7 +877,7 @@ EndLoop:
                             objDailyTransactions.TrnType = EnumTransactionType.Withdrawal
                             objDailyTransactions.AcType = gAccountType(intBMAcntNoExec)
                             objDailyTransactions.LedgerNumber = objDailyTransactions.Accounts.Ledger
-                            objDailyTransactions.CrDr = EnumClass.TransactionNatureEnum.SICredit
+                            objDailyTransactions.CrDr = EnumClass.TransactionNatureEnum.Credit
                             objDailyTransactions.Particulars = "SI No.: " & oRow("Code") & " SI Unexecution Charges"
                             objDailyTransactions.VoucherType = EnumClass.VoucherTypesEnum.PAYMENT
                             objDailyTransactions.ServiceTaxVoucherInfo = oRow("STUnExecChgVoucherInfo") & ""

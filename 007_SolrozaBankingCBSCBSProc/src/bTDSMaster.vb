@@ -1481,7 +1481,7 @@ ProcExit:
                     If pIsPayByBCPO Then
                         .CrDr = TransactionNatureEnum.DebitByBCPO
                     Else
-                        .CrDr = TransactionNatureEnum.ContraEntry '1
+                        .CrDr = TransactionNatureEnum.Contra '1
                     End If
 
                     ' When IsValid is False nothing is inserted, and the credit leg below goes out
@@ -1551,9 +1551,9 @@ ProcExit:
                 ' Bank cheque payments post as cash with CreditByBCP. Other modes post as transfer
                 ' with CreditByLocalClearing and have no debit leg in this method.
                 If pIsPayByBCPO Then
-                    .TrnType = TransactionTypeEnum.CashTrans
+                    .TrnType = TransactionTypeEnum.CASH
                 Else
-                    .TrnType = TransactionTypeEnum.TransferTrans
+                    .TrnType = TransactionTypeEnum.Transfer
                 End If
 
                 .TrnProcessType = TransProcessEnum.AutoTransaction
@@ -1768,7 +1768,7 @@ DepWiseReversal:
                 ' Reversal vouchers are dated on ReversalDate, not on the working date, and are
                 ' inserted already authorised.
                 .TrnDate = Me.ReversalDate
-                .TrnType = TransactionTypeEnum.CashTrans  '3
+                .TrnType = TransactionTypeEnum.CASH  '3
                 .BranchCode = Me.BranchCode
                 .Amount = Me.TDSAmount
                 .Authorised = 1
@@ -1810,7 +1810,7 @@ DepWiseReversal:
                         .Supervisor = Me.ReversalSupervisor
                         .Particulars = String.Format(GetBusinessMessage(BusinessResource.CommonResource2, "Msg0190"), CStr(pMagneticAc), CStr(objRsDepMast.DepositNumber))
                         .TrnDate = Me.ReversalDate
-                        .TrnType = TransactionTypeEnum.CashTrans
+                        .TrnType = TransactionTypeEnum.CASH
                         .DenominationFlag = 0
                         .Authorised = 1
                         .TrnProcessType = TransProcessEnum.AutoTransaction  '5
@@ -1934,7 +1934,7 @@ ProcExit:
                     .CurrencyCode = Me.CurrencyCode
                     .TrnDate = pWorkingDate
                     .ValueDate = pWorkingDate
-                    .TrnType = TransactionTypeEnum.CashTrans
+                    .TrnType = TransactionTypeEnum.CASH
                     .VoucherTakenFrom = ModuleTypesEnum.TDB
                     .VoucherType = VoucherTypesEnum.TDSDiffVch
                     .BranchCode = Me.BranchCode
@@ -1990,7 +1990,7 @@ ProcExit:
                     .Amount = pCurTDSAmt
                     .TrnDate = pWorkingDate
                     .ValueDate = pWorkingDate
-                    .TrnType = TransactionTypeEnum.CashTrans
+                    .TrnType = TransactionTypeEnum.CASH
                     .VoucherTakenFrom = ModuleTypesEnum.TDB
                     .VoucherType = VoucherTypesEnum.TDSDiffVch
                     .BranchCode = Me.BranchCode
@@ -2194,7 +2194,7 @@ ProcExit:
                     .Amount = Math.Abs(pCurTDSAmt)
                     .TrnDate = pWorkingDate
                     .ValueDate = pWorkingDate
-                    .TrnType = TransactionTypeEnum.CashTrans
+                    .TrnType = TransactionTypeEnum.CASH
                     .VoucherTakenFrom = ModuleTypesEnum.TDB
                     .VoucherType = VoucherTypesEnum.TDSDiffVch
                     .BranchCode = Me.BranchCode
@@ -2237,7 +2237,7 @@ ProcExit:
                     .Amount = Math.Abs(pCurTDSAmt)
                     .TrnDate = pWorkingDate
                     .ValueDate = pWorkingDate
-                    .TrnType = TransactionTypeEnum.CashTrans
+                    .TrnType = TransactionTypeEnum.CASH
                     .VoucherTakenFrom = ModuleTypesEnum.TDB
                     .VoucherType = VoucherTypesEnum.TDSDiffVch
                     .BranchCode = Me.BranchCode

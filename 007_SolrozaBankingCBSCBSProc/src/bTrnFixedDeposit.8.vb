@@ -52,7 +52,7 @@ Partial Public Class bTrnFixedDeposit
             With lObjDailyTransactions
                 .AcNo = Acno
                 .DepositNumber = DepositNumber
-                .CrDr = Solroza.Banking.CBS.Enums.EnumClass.TransactionNatureEnum.Dr
+                .CrDr = Solroza.Banking.CBS.Enums.EnumClass.TransactionNatureEnum.Debit
                 .Particulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0126"), CStr(IntCrToAcNo))
                 .Amount = TrnAmount
                 ' Every leg is dated on the branch working date but value dated EffDate, the
@@ -81,7 +81,7 @@ Partial Public Class bTrnFixedDeposit
                 ' property a leg does not set again keeps the value from the previous leg.
                 .AcNo = IntPayableAcno
                 .DepositNumber = 0
-                .CrDr = Solroza.Banking.CBS.Enums.EnumClass.TransactionNatureEnum.Dr
+                .CrDr = Solroza.Banking.CBS.Enums.EnumClass.TransactionNatureEnum.Debit
                 .Particulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0127"), CStr(Acno), CStr(DepositNumber))
                 .Amount = TrnAmount
                 .TrnDate = FetchWorkingDate(BranchCode)
@@ -104,7 +104,7 @@ Partial Public Class bTrnFixedDeposit
                 ' The extra credit leg runs only when the original ledger row was a credit. It
                 ' credits the account found by GetFDIntCrToAcNo for the same amount, date and
                 ' scroll.
-                If dttFDCurLedgerDtls.Rows(0)("crdr") = Solroza.Banking.CBS.Enums.EnumClass.TransactionNatureEnum.Cr Then
+                If dttFDCurLedgerDtls.Rows(0)("crdr") = Solroza.Banking.CBS.Enums.EnumClass.TransactionNatureEnum.Credit Then
 
                     dttFDIntCrButFalsely = lobjDBTrnFixedDeposit.GetFDIntCrToAcNo(TrnAmount, EffDate, lScrollId)
 
@@ -120,7 +120,7 @@ Partial Public Class bTrnFixedDeposit
 
                     .AcNo = IntCrToAcNo
                     .DepositNumber = 0
-                    .CrDr = Solroza.Banking.CBS.Enums.EnumClass.TransactionNatureEnum.Cr
+                    .CrDr = Solroza.Banking.CBS.Enums.EnumClass.TransactionNatureEnum.Credit
                     .Particulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0127"), CStr(Acno), CStr(DepositNumber))
                     .Amount = TrnAmount
                     .TrnDate = FetchWorkingDate(BranchCode)
@@ -154,7 +154,7 @@ Partial Public Class bTrnFixedDeposit
                 ' IntPaymentAcNo.
                 .AcNo = ConvToAcNo
                 .DepositNumber = ToDepositNo
-                .CrDr = Solroza.Banking.CBS.Enums.EnumClass.TransactionNatureEnum.Cr
+                .CrDr = Solroza.Banking.CBS.Enums.EnumClass.TransactionNatureEnum.Credit
                 .TrnType = 26
                 .Particulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0128"), CStr(IntPaymentAcNo))
                 .Amount = TrnAmount
@@ -175,7 +175,7 @@ Partial Public Class bTrnFixedDeposit
                 End If
                 .AcNo = IntPayableAcno
                 .DepositNumber = 0
-                .CrDr = Solroza.Banking.CBS.Enums.EnumClass.TransactionNatureEnum.Cr
+                .CrDr = Solroza.Banking.CBS.Enums.EnumClass.TransactionNatureEnum.Credit
                 .Particulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0129"), CStr(ConvToAcNo), CStr(ToDepositNo))
                 .Amount = TrnAmount
                 .TrnDate = FetchWorkingDate(BranchCode)
@@ -197,7 +197,7 @@ Partial Public Class bTrnFixedDeposit
 
                 .AcNo = IntPaymentAcNo
                 .DepositNumber = 0
-                .CrDr = Solroza.Banking.CBS.Enums.EnumClass.TransactionNatureEnum.Dr
+                .CrDr = Solroza.Banking.CBS.Enums.EnumClass.TransactionNatureEnum.Debit
                 .Particulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0129"), CStr(ConvToAcNo), CStr(ToDepositNo))
                 .Amount = TrnAmount
                 .TrnDate = FetchWorkingDate(BranchCode)

@@ -431,9 +431,9 @@ Public Class bTrnOthPayment : Inherits BusinessCommon : Implements IDisposable
                ' mTrnScrollID for the adjust entry.
                .ScrollID = 0
                If pIsPayByBCPO = True Then
-                  .CrDr = TransactionNatureEnum.Cr
+                  .CrDr = TransactionNatureEnum.Credit
                Else
-                  .CrDr = TransactionNatureEnum.Dr
+                  .CrDr = TransactionNatureEnum.Debit
                End If
                ' When IsValid is False nothing is posted here, DailyAuto is left unchanged, and
                ' mTrnScrollID stays 0.

@@ -454,7 +454,7 @@ Public Class bTrnVatPayment
 
                 .Amount = DailyTrans.Amount
                 If pIsPayByBCPO = True Then
-                    .CrDr = TransactionNatureEnum.CreditByTransfer
+                    .CrDr = TransactionNatureEnum.TransferCredit
                 Else
                     .CrDr = TransactionNatureEnum.CrByTransfer
                 End If

@@ -782,9 +782,9 @@ Partial Public Class bVaultTransactions
                     Case VaultTrnOptionID.Debit, VaultTrnOptionID.Credit
                         'Updating Teller
                         If mvarOptionId = VaultTrnOptionID.Debit Then
-                            MyDailyTrn.CrDr = TransactionNatureEnum.Cr
+                            MyDailyTrn.CrDr = TransactionNatureEnum.Credit
                         Else
-                            MyDailyTrn.CrDr = TransactionNatureEnum.Dr
+                            MyDailyTrn.CrDr = TransactionNatureEnum.Debit
                         End If
                         MyDailyTrn.DenominationFlag = 1
                         MyDailyTrn.CashierAuto = AutoNo

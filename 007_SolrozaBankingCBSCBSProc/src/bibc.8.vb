@@ -26,7 +26,7 @@ Partial Public Class bibc
                 aDailyTransaction = New bDailyTransactions
                 With aDailyTransaction
                     .AcNo = pDebitAcNo
-                    .CrDr = EnumClass.TransactionNatureEnum.enmTrnNatureDebit
+                    .CrDr = EnumClass.TransactionNatureEnum.Debit
                     .TrnDate = pWorkingDate
                     .VoucherTakenFrom = EnumClass.ModuleTypesEnum.enmCA
                     .VoucherType = EnumClass.VoucherTypesEnum.enmVoucherPayment
@@ -50,7 +50,7 @@ Partial Public Class bibc
                     ' nature change. The debit must be inserted before these two lines overwrite
                     ' them.
                     .AcNo = OutAcno
-                    .CrDr = EnumClass.TransactionNatureEnum.enmTrnNatureCredit
+                    .CrDr = EnumClass.TransactionNatureEnum.Credit
                     .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                 End With
             End If

@@ -180,14 +180,14 @@ Partial Public Class uDailyTransactions
                         PassingMessages &= GetBusinessMessage(BusinessResource.TransResource, "Trn0056") & "|"
                         ' The minor message is added for every nature, but the status code only
                         ' for debits.
-                        If mvarCrDr > TransactionNatureEnum.TransactionNatureCredit Then
+                        If mvarCrDr > TransactionNatureEnum.Credit Then
                             PassTrnMessages = PassTrnMessages & CStr(AccountStatusEnum.AccountStatusMinorStd) & "|"
                         End If
                     End If
                 End If
                 OperationMode = Nothing
 
-                If mvarCrDr > TransactionNatureEnum.TransactionNatureCredit Then
+                If mvarCrDr > TransactionNatureEnum.Credit Then
                     If ChequeNumber = 0 Then
                         ChequeBook = New bChequeBook
                         rsChequeBook = ChequeBook.GetValidChequeBookList(mvarAcNo)
@@ -204,7 +204,7 @@ Partial Public Class uDailyTransactions
             End If
 
 
-            If mvarCrDr < TransactionNatureEnum.TransactionNatureDebit Then
+            If mvarCrDr < TransactionNatureEnum.Debit Then
                 'The credit transaction will be passed.
                 flg = True
                 pReason = 0
@@ -260,7 +260,7 @@ Partial Public Class uDailyTransactions
 
                     ' Debits in an FC bank take the total limit from the limit account table. All
                     ' other cases use the drawing power.
-                    If Me.CrDr = TransactionNatureEnum.TransactionNatureDebit AndAlso GetBankNature() = BankNatureEnum.FC Then
+                    If Me.CrDr = TransactionNatureEnum.Debit AndAlso GetBankNature() = BankNatureEnum.FC Then
 
 
                         ACTotalLimit = New dLimitAccount().getAcTotalLimit(mvarAcNo, mvarTrnDate, False)

@@ -184,7 +184,7 @@ Partial Public Class uDailyTransactions
 
             ' This relies on every credit nature numbering below enuCashWithdrawal. Credits are
             ' looked up on the paying side of the i-bit, debits on the transfer side.
-            If CrDr < TransactionNatureEnum.enuCashWithdrawal Then
+            If CrDr < TransactionNatureEnum.CashWithdrawal Then
                 intIBITOrgResp = IBITOrgRespEnum.enuPaying
             Else
                 intIBITOrgResp = IBITOrgRespEnum.enuTransfer
@@ -274,7 +274,7 @@ Exit_fun:
             ' nonzero. For example, with MinFirstEntryCashAmt 500, a first cash deposit of 499
             ' fails. Failures accumulate in ErrorStr.
             If objAccType.GetRecord(intAcType, pCurrencyCode) = True Then
-                If (intCrDr = TransactionNatureEnum.enuCashDeposit Or intCrDr = TransactionNatureEnum.enuCashWithdrawal) _
+                If (intCrDr = TransactionNatureEnum.CashDeposit Or intCrDr = TransactionNatureEnum.CashWithdrawal) _
                     And objAccType.FirstEntryCashAllowed <> 0 Then
                     If crTrnAmount < objAccType.MinFirstEntryCashAmt Then
                         isTrnValidForFirstEntry = False
@@ -292,7 +292,7 @@ Exit_fun:
                     End If
                 End If
 
-                If intCrDr = TransactionNatureEnum.enuTrfCr Or intCrDr = TransactionNatureEnum.enuTrfDr Then
+                If intCrDr = TransactionNatureEnum.TransferCredit Or intCrDr = TransactionNatureEnum.TransferDebit Then
                     If objAccType.FirstEntryTrfAllowed <> 0 Then
                         If crTrnAmount < objAccType.MinFirstEntryTrfAmt Then
                             isTrnValidForFirstEntry = False
@@ -326,13 +326,13 @@ Exit_fun:
                 ' When intCrDr is below enuCashWithdrawal, the first branch takes every credit
                 ' except clearing credit, transfer credits included, against the cash limit. The
                 ' ElseIf is reached only for enuClgProcessingCr.
-                If intCrDr <> TransactionNatureEnum.enuClgProcessingCr And intCrDr < TransactionNatureEnum.enuCashWithdrawal Then
+                If intCrDr <> TransactionNatureEnum.enuClgProcessingCr And intCrDr < TransactionNatureEnum.CashWithdrawal Then
                     If crAmount > objAccType.CrCashTrnsLimit Then
                         isTrnValidDuringNewAcPeriod = False
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource,
                                                                  "Trn0348") & "|"
                     End If
-                ElseIf intCrDr < TransactionNatureEnum.enuCashWithdrawal Then
+                ElseIf intCrDr < TransactionNatureEnum.CashWithdrawal Then
                     If crAmount > objAccType.CrOtherLimit Then
                         isTrnValidDuringNewAcPeriod = False
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource,
@@ -343,13 +343,13 @@ Exit_fun:
                 ' Debits are the natures above enuTrfCr. Clearing debit goes to DrOtherLimit and
                 ' every other debit goes to DrCashTrnsLimit. Limits are exclusive: an amount equal
                 ' to the limit passes.
-                If intCrDr <> TransactionNatureEnum.enuClgProcessingDr And intCrDr > TransactionNatureEnum.enuTrfCr Then
+                If intCrDr <> TransactionNatureEnum.enuClgProcessingDr And intCrDr > TransactionNatureEnum.TransferCredit Then
                     If crAmount > objAccType.DrCashTrnsLimit Then
                         isTrnValidDuringNewAcPeriod = False
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource,
                                                                  "Trn0350") & "|"
                     End If
-                ElseIf intCrDr > TransactionNatureEnum.enuTrfCr Then
+                ElseIf intCrDr > TransactionNatureEnum.TransferCredit Then
                     If crAmount > objAccType.DrOtherLimit Then
                         isTrnValidDuringNewAcPeriod = False
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource,
@@ -483,12 +483,12 @@ Exit_fun:
 
             ' The old account gets the opposite side of the original. For example, an original
             ' credit of 1000 gives TrfDr 1000 on the old account and TrfCr 1000 on the new one.
-            If intCrDr < TransactionNatureEnum.enuCashWithdrawal Then
-                CrDr = TransactionNatureEnum.enuTrfDr
-                TrnType = TransactionNatureEnum.enuTrfDr
+            If intCrDr < TransactionNatureEnum.CashWithdrawal Then
+                CrDr = TransactionNatureEnum.TransferDebit
+                TrnType = TransactionNatureEnum.TransferDebit
             Else
-                CrDr = TransactionNatureEnum.enuTrfCr
-                TrnType = TransactionNatureEnum.enuTrfCr
+                CrDr = TransactionNatureEnum.TransferCredit
+                TrnType = TransactionNatureEnum.TransferCredit
             End If
 
 
@@ -529,12 +529,12 @@ Exit_fun:
             AcNo = dblNewAcno
             AcType = lg1stEntryAcType
 
-            If intCrDr < TransactionNatureEnum.enuCashWithdrawal Then
-                CrDr = TransactionNatureEnum.enuTrfCr
-                TrnType = TransactionNatureEnum.enuTrfCr
+            If intCrDr < TransactionNatureEnum.CashWithdrawal Then
+                CrDr = TransactionNatureEnum.TransferCredit
+                TrnType = TransactionNatureEnum.TransferCredit
             Else
-                CrDr = TransactionNatureEnum.enuTrfDr
-                TrnType = TransactionNatureEnum.enuTrfDr
+                CrDr = TransactionNatureEnum.TransferDebit
+                TrnType = TransactionNatureEnum.TransferDebit
             End If
 
             ' Reset so the second insert gets its own auto number. strReturn already holds the

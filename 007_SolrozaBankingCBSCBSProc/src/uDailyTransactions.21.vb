@@ -84,7 +84,7 @@ Partial Public Class uDailyTransactions
                 If bValidate = True Then
                     ' Any code below Debits counts as a credit. Every other code, including
                     ' unexpected ones, is totalled as a debit.
-                    If CrDr < EnumClass.TransactionNatureEnum.Debits Then
+                    If CrDr < EnumClass.TransactionNatureEnum.Debit Then
                         crTotCrAmt = crTotCrAmt + Amount
                         sCrData = sCrData & sSendData & "|"
                     Else

@@ -28,7 +28,7 @@ Partial Public Class uDailyTransactions
                     Return False
                 End If
                 Select Case CrDr
-                    Case TransactionNatureEnum.Cash_Credit, TransactionNatureEnum.Transfer_Credit, TransactionNatureEnum.Clearing_Credit
+                    Case TransactionNatureEnum.CashCredit, TransactionNatureEnum.TransferCredit, TransactionNatureEnum.ClearingCredit
                         Select Case VoucherType
                             Case VoucherTypesEnum.SundryPayment
                                 If Not isValidForIBITDeletion() Then
@@ -40,7 +40,7 @@ Partial Public Class uDailyTransactions
                             ErrorStr = ErrorStr & WarningMessages
                             Return False
                         End If
-                    Case TransactionNatureEnum.Cash_Debit, TransactionNatureEnum.Transfer_Debit, TransactionNatureEnum.Clearing_Debit
+                    Case TransactionNatureEnum.CashDebit, TransactionNatureEnum.TransferDebit, TransactionNatureEnum.ClearingDebit
                         Select Case VoucherType
                             Case VoucherTypesEnum.FDRDInstallment, VoucherTypesEnum.TDSDeposit
                                 ' An FD/RD instalment or TDS deposit debit may be marked only
@@ -129,13 +129,13 @@ Partial Public Class uDailyTransactions
                 ' If no passing-level row exists for this level, branch grade and currency, no
                 ' amount limit is checked.
                 If mPassingLevel.GetRecord(mOprPassingLevel, BranchMaster.BranchGrade, CurrencyCode) Then
-                    If CrDr = TransactionNatureEnum.Cash_Credit Then
+                    If CrDr = TransactionNatureEnum.CashCredit Then
                         mVoucherPassingAmount = mPassingLevel.CreditCash
-                    ElseIf CrDr = TransactionNatureEnum.Transfer_Credit Then
+                    ElseIf CrDr = TransactionNatureEnum.TransferCredit Then
                         mVoucherPassingAmount = mPassingLevel.CreditTransfer
-                    ElseIf CrDr = TransactionNatureEnum.Cash_Debit Then
+                    ElseIf CrDr = TransactionNatureEnum.CashDebit Then
                         mVoucherPassingAmount = mPassingLevel.DebitCash
-                    ElseIf CrDr = TransactionNatureEnum.Transfer_Debit Then
+                    ElseIf CrDr = TransactionNatureEnum.TransferDebit Then
                         mVoucherPassingAmount = mPassingLevel.DebitTransfer
                     End If
                     ' Clearing natures match no branch above and leave the limit at zero, so any
@@ -197,7 +197,7 @@ Partial Public Class uDailyTransactions
                 mScrollId = tDT.Rows(0).Item("ScrollID")
             End If
 
-            tDT = ivc.GetRecByScrollIdAndCrDr(ScrollID, BranchCode, TransactionNatureEnum.Transfer_Credit, VoucherTypesEnum.CashVoucher, ModuleTypesEnum.RetailProducts)
+            tDT = ivc.GetRecByScrollIdAndCrDr(ScrollID, BranchCode, TransactionNatureEnum.TransferCredit, VoucherTypesEnum.CashVoucher, ModuleTypesEnum.RetailProducts)
             If Not (tDT Is Nothing Or tDT.Rows.Count = 0) Then
                 mCrAuto = tDT.Rows(0).Item("Auto")
                 If IsValidForOthPay(True) Then
@@ -238,7 +238,7 @@ Partial Public Class uDailyTransactions
 
             ' A transfer credit cash voucher still present in the scroll stops the deletion, and
             ' False is returned.
-            tDT = ivc.GetRecByScrollIdAndCrDr(ScrollID, BranchCode, TransactionNatureEnum.Transfer_Credit, VoucherTypesEnum.CashVoucher, ModuleTypesEnum.RetailProducts)
+            tDT = ivc.GetRecByScrollIdAndCrDr(ScrollID, BranchCode, TransactionNatureEnum.TransferCredit, VoucherTypesEnum.CashVoucher, ModuleTypesEnum.RetailProducts)
             If Not (tDT Is Nothing Or tDT.Rows.Count = 0) Then
                 DelTaxVchNoAgainstOthPay = False
                 Exit Function
@@ -346,7 +346,7 @@ Partial Public Class uDailyTransactions
                     If GetRecord(iBranchCode, pTrnDate, iAutoNo, Nothing) Then
                         ' Credits are picked by comparing the nature with Cash_Debit. This depends
                         ' on every credit nature being ordered below Cash_Debit in the enum.
-                        If CrDr < TransactionNatureEnum.Cash_Debit Then
+                        If CrDr < TransactionNatureEnum.CashDebit Then
                             'BUSS RULE NO 108
 
                             If Not IsValidForBalanceShort(True) Then

@@ -105,9 +105,9 @@ Partial Public Class uDailyTransactions
 
                     ' CrDr is never changed, so both vouchers take the same nature. Any other
                     ' value leaves TrnType as it was.
-                    If Me.CrDr = Enums.EnumClass.TransactionNatureEnum.Cr Then
+                    If Me.CrDr = Enums.EnumClass.TransactionNatureEnum.Credit Then
                         Me.TrnType = 1
-                    ElseIf Me.CrDr = Enums.EnumClass.TransactionNatureEnum.Dr Then
+                    ElseIf Me.CrDr = Enums.EnumClass.TransactionNatureEnum.Debit Then
                         Me.TrnType = 3
                     End If
 
@@ -163,9 +163,9 @@ Partial Public Class uDailyTransactions
             Me.AcNo = GLAccount
 
 
-            If Me.CrDr = Enums.EnumClass.TransactionNatureEnum.Cr Then
+            If Me.CrDr = Enums.EnumClass.TransactionNatureEnum.Credit Then
                 Me.TrnType = 1
-            ElseIf Me.CrDr = Enums.EnumClass.TransactionNatureEnum.Dr Then
+            ElseIf Me.CrDr = Enums.EnumClass.TransactionNatureEnum.Debit Then
                 Me.TrnType = 3
             End If
 

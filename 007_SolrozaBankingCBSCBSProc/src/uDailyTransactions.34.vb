@@ -226,10 +226,10 @@ Partial Public Class uDailyTransactions
                 objTransDetails.ValueDate = DBNull.Value
                 objTransDetails.AcNo = lPLAccountNumber
                 ' A CrDr other than these two leaves TrnType as it was.
-                If objTransDetails.CrDr = TransactionNatureEnum.CreditByCash Then
-                    objTransDetails.TrnType = TransactionTypeEnum.CashTrans
-                ElseIf objTransDetails.CrDr = TransactionNatureEnum.CreditByTransfer Then
-                    objTransDetails.TrnType = TransactionTypeEnum.TransferTrans
+                If objTransDetails.CrDr = TransactionNatureEnum.CashCredit Then
+                    objTransDetails.TrnType = TransactionTypeEnum.CASH
+                ElseIf objTransDetails.CrDr = TransactionNatureEnum.TransferCredit Then
+                    objTransDetails.TrnType = TransactionTypeEnum.Transfer
                 End If
                 With objTransDetails
                     objTransDetails.Particulars = "Locker Rent PL Voucher Against Trans# " & lServiceTaxTransNo & "  " & _
@@ -249,7 +249,7 @@ Partial Public Class uDailyTransactions
                 Else
                     objTransDetails.ServiceTaxVoucherInfo = strtaxvoucher
                 End If
-                If objTransDetails.TrnType = TransactionTypeEnum.CashTrans Then
+                If objTransDetails.TrnType = TransactionTypeEnum.CASH Then
                     objTransDetails.ScrollID = 0
                 End If
                 blnSuccess = objTransDetails.InsertUpdateRecord
@@ -290,10 +290,10 @@ Partial Public Class uDailyTransactions
                     objTransDetails.TokenID = 0
                     objTransDetails.ValueDate = DBNull.Value
                     objTransDetails.AcNo = lGLAccountNumber
-                    If objTransDetails.CrDr = TransactionNatureEnum.CreditByCash Then
-                        objTransDetails.TrnType = TransactionTypeEnum.CashTrans
-                    ElseIf objTransDetails.CrDr = TransactionNatureEnum.CreditByTransfer Then
-                        objTransDetails.TrnType = TransactionTypeEnum.TransferTrans
+                    If objTransDetails.CrDr = TransactionNatureEnum.CashCredit Then
+                        objTransDetails.TrnType = TransactionTypeEnum.CASH
+                    ElseIf objTransDetails.CrDr = TransactionNatureEnum.TransferCredit Then
+                        objTransDetails.TrnType = TransactionTypeEnum.Transfer
                     End If
                     With objTransDetails
                         objTransDetails.Particulars = "Locker Rent GL Voucher Against Trans# " & lServiceTaxTransNo & "  " & _
@@ -308,7 +308,7 @@ Partial Public Class uDailyTransactions
                     objTransDetails.EntryNode = objTransDetails.AuthorisationNode
                     objTransDetails.ServiceTaxVoucherInfo = ""
 
-                    If objTransDetails.TrnType = TransactionTypeEnum.CashTrans Then
+                    If objTransDetails.TrnType = TransactionTypeEnum.CASH Then
                         objTransDetails.ScrollID = 0
                     End If
                     ' Trn0529 reports success with the transaction number and amount. Trn0530
@@ -366,10 +366,10 @@ Partial Public Class uDailyTransactions
                     objTransDetails.TokenID = 0
                     objTransDetails.ValueDate = DBNull.Value
                     objTransDetails.AcNo = lGLAccountNumber
-                    If objTransDetails.CrDr = TransactionNatureEnum.CreditByCash Then
-                        objTransDetails.TrnType = TransactionTypeEnum.CashTrans
-                    ElseIf objTransDetails.CrDr = TransactionNatureEnum.CreditByTransfer Then
-                        objTransDetails.TrnType = TransactionTypeEnum.TransferTrans
+                    If objTransDetails.CrDr = TransactionNatureEnum.CashCredit Then
+                        objTransDetails.TrnType = TransactionTypeEnum.CASH
+                    ElseIf objTransDetails.CrDr = TransactionNatureEnum.TransferCredit Then
+                        objTransDetails.TrnType = TransactionTypeEnum.Transfer
                     End If
                     With objTransDetails
                         objTransDetails.Particulars = "Locker Rent GL Voucher Against Trans# " & lServiceTaxTransNo & "  " & _
@@ -386,7 +386,7 @@ Partial Public Class uDailyTransactions
                     objTransDetails.EntryNode = objTransDetails.AuthorisationNode
                     objTransDetails.ServiceTaxVoucherInfo = ""
 
-                    If objTransDetails.TrnType = TransactionTypeEnum.CashTrans Then
+                    If objTransDetails.TrnType = TransactionTypeEnum.CASH Then
                         objTransDetails.ScrollID = 0
                     End If
                     blnSuccess = objTransDetails.InsertUpdateRecord
@@ -414,7 +414,7 @@ Partial Public Class uDailyTransactions
                         objTransDetails.Amount = Math.Round(lLockerTrnCharge, 2)
 
                         objTransDetails.CrDr = TransactionNatureEnum.Credit
-                        objTransDetails.TrnType = TransactionTypeEnum.TransferTrans
+                        objTransDetails.TrnType = TransactionTypeEnum.Transfer
                         With objTransDetails
                             objTransDetails.Particulars = "Locker Rent GL Voucher Against Trans# " & lServiceTaxTransNo & "  " & _
                                                         dueDate & " TO " & dueNewDate & "  " & objBankAccount.LockerAccount.LockerType & " - " & _
@@ -428,7 +428,7 @@ Partial Public Class uDailyTransactions
                         objTransDetails.Operator_Renamed = objTransDetails.Supervisor
                         objTransDetails.EntryNode = objTransDetails.AuthorisationNode
                         objTransDetails.ServiceTaxVoucherInfo = ""
-                        If objTransDetails.TrnType = TransactionTypeEnum.CashTrans Then
+                        If objTransDetails.TrnType = TransactionTypeEnum.CASH Then
                             objTransDetails.ScrollID = 0
                         End If
                         blnSuccess = objTransDetails.InsertUpdateRecord
@@ -452,8 +452,8 @@ Partial Public Class uDailyTransactions
                         objTransDetails.ValueDate = DBNull.Value
                         objTransDetails.Amount = Math.Round(lLockerTrnCharge, 2)
                         objTransDetails.AcNo = lPLAccountNumber
-                        objTransDetails.CrDr = TransactionNatureEnum.CreditByTransfer
-                        objTransDetails.TrnType = TransactionTypeEnum.TransferTrans
+                        objTransDetails.CrDr = TransactionNatureEnum.TransferCredit
+                        objTransDetails.TrnType = TransactionTypeEnum.Transfer
                         With objTransDetails
                             objTransDetails.Particulars = "Locker Rent PL Voucher Against Trans# " & lServiceTaxTransNo & "  " & _
                                          dueDate & " TO " & dueNewDate & "  " & objBankAccount.LockerAccount.LockerType & " - " & _
@@ -467,7 +467,7 @@ Partial Public Class uDailyTransactions
                         objTransDetails.SystemGenerated = SystemGeneratedEnum.SystemGenerated
                         objTransDetails.Operator_Renamed = objTransDetails.Supervisor
                         objTransDetails.EntryNode = objTransDetails.AuthorisationNode
-                        If objTransDetails.TrnType = TransactionTypeEnum.CashTrans Then
+                        If objTransDetails.TrnType = TransactionTypeEnum.CASH Then
                             objTransDetails.ScrollID = 0
                         End If
 
@@ -505,7 +505,7 @@ Partial Public Class uDailyTransactions
                             objTransDetails.Amount = Math.Round(lServiceCharge, 2)
                             objTransDetails.AcNo = lRefAcNo
                             objTransDetails.CrDr = TransactionNatureEnum.Credit
-                            objTransDetails.TrnType = TransactionTypeEnum.TransferTrans
+                            objTransDetails.TrnType = TransactionTypeEnum.Transfer
                             With objTransDetails
                                 .Particulars = "Locker Rent S.tax Voucher Against Trans# " & lServiceTaxTransNo & "  " & _
                                                 dueDate & " TO " & dueNewDate & "  " & objBankAccount.LockerAccount.LockerType & " - " & _
@@ -519,7 +519,7 @@ Partial Public Class uDailyTransactions
                             objTransDetails.Operator_Renamed = objTransDetails.Supervisor
                             objTransDetails.EntryNode = objTransDetails.AuthorisationNode
                             objTransDetails.ServiceTaxVoucherInfo = ""
-                            If objTransDetails.TrnType = TransactionTypeEnum.CashTrans Then
+                            If objTransDetails.TrnType = TransactionTypeEnum.CASH Then
                                 objTransDetails.ScrollID = 0
                             End If
                             blnSuccess = objTransDetails.InsertUpdateRecord
@@ -548,10 +548,10 @@ Partial Public Class uDailyTransactions
                     objTransDetails.TokenID = 0
                     objTransDetails.ValueDate = DBNull.Value
                     objTransDetails.AcNo = lPLAccountNumber
-                    If objTransDetails.CrDr = TransactionNatureEnum.CreditByCash Then
-                        objTransDetails.TrnType = TransactionTypeEnum.CashTrans
-                    ElseIf objTransDetails.CrDr = TransactionNatureEnum.CreditByTransfer Then
-                        objTransDetails.TrnType = TransactionTypeEnum.TransferTrans
+                    If objTransDetails.CrDr = TransactionNatureEnum.CashCredit Then
+                        objTransDetails.TrnType = TransactionTypeEnum.CASH
+                    ElseIf objTransDetails.CrDr = TransactionNatureEnum.TransferCredit Then
+                        objTransDetails.TrnType = TransactionTypeEnum.Transfer
                     End If
                     With objTransDetails
                         .Particulars = "Locker Rent PL Voucher Against Trans# " & lServiceTaxTransNo & "  " & _
@@ -566,7 +566,7 @@ Partial Public Class uDailyTransactions
                     objTransDetails.SystemGenerated = SystemGeneratedEnum.SystemGenerated
                     objTransDetails.Operator_Renamed = objTransDetails.Supervisor
                     objTransDetails.EntryNode = objTransDetails.AuthorisationNode
-                    If objTransDetails.TrnType = TransactionTypeEnum.CashTrans Then
+                    If objTransDetails.TrnType = TransactionTypeEnum.CASH Then
                         objTransDetails.ScrollID = 0
                     End If
 
@@ -600,7 +600,7 @@ Partial Public Class uDailyTransactions
                                 objTransDetails.Amount = Math.Round(lServiceCharge, 2)
                                 objTransDetails.AcNo = lRefAcNo
                                 objTransDetails.CrDr = TransactionNatureEnum.Credit
-                                objTransDetails.TrnType = TransactionTypeEnum.TransferTrans
+                                objTransDetails.TrnType = TransactionTypeEnum.Transfer
                                 With objTransDetails
                                     .Particulars = "Locker Rent S.tax Voucher Against Trans# " & lServiceTaxTransNo & "  " & _
                                                     dueDate & " TO " & dueNewDate & "  " & objBankAccount.LockerAccount.LockerType & " - " & _
@@ -615,7 +615,7 @@ Partial Public Class uDailyTransactions
                                 objTransDetails.Operator_Renamed = objTransDetails.Supervisor
                                 objTransDetails.EntryNode = objTransDetails.AuthorisationNode
                                 objTransDetails.ServiceTaxVoucherInfo = ""
-                                If objTransDetails.TrnType = TransactionTypeEnum.CashTrans Then
+                                If objTransDetails.TrnType = TransactionTypeEnum.CASH Then
                                     objTransDetails.ScrollID = 0
                                 End If
                                 blnSuccess = objTransDetails.InsertUpdateRecord
@@ -653,10 +653,10 @@ Partial Public Class uDailyTransactions
                     objTransDetails.TokenID = 0
                     objTransDetails.ValueDate = DBNull.Value
                     objTransDetails.AcNo = lGLAccountNumber
-                    If objTransDetails.CrDr = TransactionNatureEnum.CreditByCash Then
-                        objTransDetails.TrnType = TransactionTypeEnum.CashTrans
-                    ElseIf objTransDetails.CrDr = TransactionNatureEnum.CreditByTransfer Then
-                        objTransDetails.TrnType = TransactionTypeEnum.TransferTrans
+                    If objTransDetails.CrDr = TransactionNatureEnum.CashCredit Then
+                        objTransDetails.TrnType = TransactionTypeEnum.CASH
+                    ElseIf objTransDetails.CrDr = TransactionNatureEnum.TransferCredit Then
+                        objTransDetails.TrnType = TransactionTypeEnum.Transfer
                     End If
 
                     With objTransDetails
@@ -673,7 +673,7 @@ Partial Public Class uDailyTransactions
                     objTransDetails.Operator_Renamed = objTransDetails.Supervisor
                     objTransDetails.EntryNode = objTransDetails.AuthorisationNode
                     objTransDetails.ServiceTaxVoucherInfo = ""
-                    If objTransDetails.TrnType = TransactionTypeEnum.CashTrans Then
+                    If objTransDetails.TrnType = TransactionTypeEnum.CASH Then
                         objTransDetails.ScrollID = 0
                     End If
                     blnSuccess = objTransDetails.InsertUpdateRecord
@@ -699,7 +699,7 @@ Partial Public Class uDailyTransactions
                         objTransDetails.Amount = Math.Round(lLockerTrnCharge, 2)
 
                         objTransDetails.CrDr = TransactionNatureEnum.Credit
-                        objTransDetails.TrnType = TransactionTypeEnum.TransferTrans
+                        objTransDetails.TrnType = TransactionTypeEnum.Transfer
                         With objTransDetails
                             .Particulars = "Locker Rent GL Voucher Against Trans# " & lServiceTaxTransNo & "  " & _
                                            dueDate & " TO " & dueNewDate & "  " & objBankAccount.LockerAccount.LockerType & " - " & _
@@ -714,7 +714,7 @@ Partial Public Class uDailyTransactions
                         objTransDetails.Operator_Renamed = objTransDetails.Supervisor
                         objTransDetails.EntryNode = objTransDetails.AuthorisationNode
                         objTransDetails.ServiceTaxVoucherInfo = ""
-                        If objTransDetails.TrnType = TransactionTypeEnum.CashTrans Then
+                        If objTransDetails.TrnType = TransactionTypeEnum.CASH Then
                             objTransDetails.ScrollID = 0
                         End If
                         blnSuccess = objTransDetails.InsertUpdateRecord
@@ -738,8 +738,8 @@ Partial Public Class uDailyTransactions
                         objTransDetails.ValueDate = DBNull.Value
                         objTransDetails.Amount = Math.Round(lLockerTrnCharge, 2)
                         objTransDetails.AcNo = lPLAccountNumber
-                        objTransDetails.CrDr = TransactionNatureEnum.CreditByTransfer
-                        objTransDetails.TrnType = TransactionTypeEnum.TransferTrans
+                        objTransDetails.CrDr = TransactionNatureEnum.TransferCredit
+                        objTransDetails.TrnType = TransactionTypeEnum.Transfer
                         With objTransDetails
                             .Particulars = "Locker Rent PL Voucher Against Trans# " & lServiceTaxTransNo & "  " & _
                                             dueDate & " TO " & dueNewDate & "  " & objBankAccount.LockerAccount.LockerType & " - " & _
@@ -751,7 +751,7 @@ Partial Public Class uDailyTransactions
                         objTransDetails.SystemGenerated = SystemGeneratedEnum.SystemGenerated
                         objTransDetails.Operator_Renamed = objTransDetails.Supervisor
                         objTransDetails.EntryNode = objTransDetails.AuthorisationNode
-                        If objTransDetails.TrnType = TransactionTypeEnum.CashTrans Then
+                        If objTransDetails.TrnType = TransactionTypeEnum.CASH Then
                             objTransDetails.ScrollID = 0
                         End If
                         If objLockerBranchparam.GetRecord(objTransDetails.BranchCode, objBankAccount.LockerAccount.LockerType) Then
@@ -781,7 +781,7 @@ Partial Public Class uDailyTransactions
                             objTransDetails.Amount = Math.Round(lServiceCharge, 2)
                             objTransDetails.AcNo = lRefAcNo
                             objTransDetails.CrDr = TransactionNatureEnum.Credit
-                            objTransDetails.TrnType = TransactionTypeEnum.TransferTrans
+                            objTransDetails.TrnType = TransactionTypeEnum.Transfer
                             With objTransDetails
                                 .Particulars = "Locker Rent S.tax Voucher Against Trans# " & lServiceTaxTransNo & "  " & _
                                                 dueDate & " TO " & dueNewDate & "  " & objBankAccount.LockerAccount.LockerType & " - " & _
@@ -795,7 +795,7 @@ Partial Public Class uDailyTransactions
                             objTransDetails.Operator_Renamed = objTransDetails.Supervisor
                             objTransDetails.EntryNode = objTransDetails.AuthorisationNode
                             objTransDetails.ServiceTaxVoucherInfo = ""
-                            If objTransDetails.TrnType = TransactionTypeEnum.CashTrans Then
+                            If objTransDetails.TrnType = TransactionTypeEnum.CASH Then
                                 objTransDetails.ScrollID = 0
                             End If
                             blnSuccess = objTransDetails.InsertUpdateRecord

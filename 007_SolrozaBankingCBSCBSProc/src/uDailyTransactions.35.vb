@@ -195,8 +195,8 @@ Partial Public Class uDailyTransactions
                     ' nature. If that nature is none of the six listed, mvarTrnType keeps
                     ' pintTrnType from the first leg.
                     mvarAcNo = dblTrnBaseCurrencyNostro : mvarCrDr = pCrDr : If mvarCrDr = TransactionNatureEnum.TransferCredit Or mvarCrDr = TransactionNatureEnum.TransferDebit Then mvarTrnType = ChequeTypeEnum.Transfer
-                    If mvarCrDr = TransactionNatureEnum.CreditCash Or mvarCrDr = TransactionNatureEnum.DebitCash Then mvarTrnType = ChequeTypeEnum.Cash
-                    If mvarCrDr = TransactionNatureEnum.CreditClearing Or mvarCrDr = TransactionNatureEnum.DebitClearing Then mvarTrnType = ChequeTypeEnum.Clearing
+                    If mvarCrDr = TransactionNatureEnum.CashCredit Or mvarCrDr = TransactionNatureEnum.CashDebit Then mvarTrnType = ChequeTypeEnum.Cash
+                    If mvarCrDr = TransactionNatureEnum.ClearingCredit Or mvarCrDr = TransactionNatureEnum.ClearingDebit Then mvarTrnType = ChequeTypeEnum.Clearing
                     ' The amount is already in the transaction currency, so the rate is 1. A
                     ' currency amount of 100 posts Amount 100 and CurrencyAmount 100.
                     mvarAmount = pcrCurrencyAmt : mvarCurrencyCode = pstrTrnCurrencyCode : mvarCurrencyAmount = mvarAmount : mvarCurrencyRate = 1
@@ -387,8 +387,8 @@ Partial Public Class uDailyTransactions
         Const ProcName As String = "GetCashierTrnDetails"
         Try
             ' Clearing natures never load cashier details and are reported as True.
-            If CrDr = TransactionNatureEnum.CreditCash Or CrDr = TransactionNatureEnum.TransferCredit Or _
-                CrDr = TransactionNatureEnum.DebitCash Or CrDr = TransactionNatureEnum.TransferDebit Then
+            If CrDr = TransactionNatureEnum.CashCredit Or CrDr = TransactionNatureEnum.TransferCredit Or _
+                CrDr = TransactionNatureEnum.CashDebit Or CrDr = TransactionNatureEnum.TransferDebit Then
                 ' Daily transaction vouchers are looked up even when the cashier auto number is 0.
                 If VoucherTakenFrom = ModuleTypesEnum.DailyTransactions Or mvarCashierAuto > 0 Then
                     ' A new object replaces any earlier CashierTrn even if the lookup then fails

@@ -135,12 +135,12 @@ Partial Public Class uDailyTransactions
                         ' CashDeposit become Withdraw, while 4, 6 and CashWithdraw become Credit.
                         ' Any other value is posted with the original side unchanged.
                         If pintOrgCrDr = TransactionNatureEnum.Credit Or pintOrgCrDr = TransactionNatureEnum.Deposit Then
-                            Me.mvarCrDr = TransactionNatureEnum.Withdraw
+                            Me.mvarCrDr = TransactionNatureEnum.Withdrawal
                         ElseIf pintOrgCrDr = 4 Or pintOrgCrDr = 6 Then
                             Me.mvarCrDr = TransactionNatureEnum.Credit
                         ElseIf pintOrgCrDr = TransactionNatureEnum.CashDeposit Then
-                            Me.mvarCrDr = TransactionNatureEnum.Withdraw
-                        ElseIf pintOrgCrDr = TransactionNatureEnum.CashWithdraw Then
+                            Me.mvarCrDr = TransactionNatureEnum.Withdrawal
+                        ElseIf pintOrgCrDr = TransactionNatureEnum.CashWithdrawal Then
                             Me.mvarCrDr = TransactionNatureEnum.Credit
                         End If
 
@@ -152,7 +152,7 @@ Partial Public Class uDailyTransactions
                         ' For original side 1, 4, CashDeposit and CashWithdraw the entries carry
                         ' no scroll ID. The field is not reset afterwards, so every later entry in
                         ' this call gets the same value.
-                        If pintOrgCrDr = 1 Or pintOrgCrDr = 4 Or pintOrgCrDr = TransactionNatureEnum.CashDeposit Or pintOrgCrDr = TransactionNatureEnum.CashWithdraw Then '4.5.2010
+                        If pintOrgCrDr = 1 Or pintOrgCrDr = 4 Or pintOrgCrDr = TransactionNatureEnum.CashDeposit Or pintOrgCrDr = TransactionNatureEnum.CashWithdrawal Then '4.5.2010
                             Me.mvarScrollID = 0
                         End If
 
@@ -214,7 +214,7 @@ Partial Public Class uDailyTransactions
 
                             '4.3 Reverse Transaction Type.
                             If lActualSignForTrnBr < 4 Then
-                                Me.mvarCrDr = TransactionNatureEnum.Withdraw
+                                Me.mvarCrDr = TransactionNatureEnum.Withdrawal
                             Else
                                 Me.mvarCrDr = TransactionNatureEnum.Credit
                             End If
@@ -230,7 +230,7 @@ Partial Public Class uDailyTransactions
                             End If
 
                             '4.7.2010
-                            If pintOrgCrDr = TransactionNatureEnum.CashWithdraw And pOrgVchTakenFrom = ModuleTypesEnum.O_Cash_Payment Then
+                            If pintOrgCrDr = TransactionNatureEnum.CashWithdrawal And pOrgVchTakenFrom = ModuleTypesEnum.O_Cash_Payment Then
                                 Me.TrnProcessType = TransProcessEnum.Transaction_Cancel
                             End If
 
@@ -324,19 +324,19 @@ Partial Public Class uDailyTransactions
                         Me.mvarVoucherType = VoucherTypesEnum.Cash
                         Me.mvarVoucherTakenFrom = pOrgVchTakenFrom
                         If pintOrgCrDr = TransactionNatureEnum.Credit Or pintOrgCrDr = TransactionNatureEnum.Deposit Then
-                            Me.mvarCrDr = TransactionNatureEnum.Withdraw
+                            Me.mvarCrDr = TransactionNatureEnum.Withdrawal
                         ElseIf pintOrgCrDr = 4 Or pintOrgCrDr = 6 Then
                             Me.mvarCrDr = TransactionNatureEnum.Credit
                         ElseIf pintOrgCrDr = TransactionNatureEnum.CashDeposit Then
-                            Me.mvarCrDr = TransactionNatureEnum.Withdraw
-                        ElseIf pintOrgCrDr = TransactionNatureEnum.CashWithdraw Then
+                            Me.mvarCrDr = TransactionNatureEnum.Withdrawal
+                        ElseIf pintOrgCrDr = TransactionNatureEnum.CashWithdrawal Then
                             Me.mvarCrDr = TransactionNatureEnum.Credit
                         End If
 
                         '3.7.2010 
                         lActualSignForTrnBr = Me.mvarCrDr
                         Me.mvarScrollID = plgScrollID
-                        If pintOrgCrDr = 1 Or pintOrgCrDr = 4 Or pintOrgCrDr = TransactionNatureEnum.CashDeposit Or pintOrgCrDr = TransactionNatureEnum.CashWithdraw Then
+                        If pintOrgCrDr = 1 Or pintOrgCrDr = 4 Or pintOrgCrDr = TransactionNatureEnum.CashDeposit Or pintOrgCrDr = TransactionNatureEnum.CashWithdrawal Then
                             Me.mvarScrollID = 0
                         End If
                         Me.mvarTDBatchNumber = pTDBatchNo
@@ -389,7 +389,7 @@ Partial Public Class uDailyTransactions
 
                             '3.4 Reverse Transaction Type.
                             If lActualSignForTrnBr < 4 Then
-                                Me.mvarCrDr = TransactionNatureEnum.Withdraw
+                                Me.mvarCrDr = TransactionNatureEnum.Withdrawal
                             Else
                                 Me.mvarCrDr = TransactionNatureEnum.Credit
                             End If
@@ -401,7 +401,7 @@ Partial Public Class uDailyTransactions
                             End If
 
                             '4.7.2010
-                            If pintOrgCrDr = TransactionNatureEnum.CashWithdraw And pOrgVchTakenFrom = ModuleTypesEnum.O_Cash_Payment Then
+                            If pintOrgCrDr = TransactionNatureEnum.CashWithdrawal And pOrgVchTakenFrom = ModuleTypesEnum.O_Cash_Payment Then
                                 Me.TrnProcessType = TransProcessEnum.Transaction_Cancel
                             End If
 
@@ -447,7 +447,7 @@ Partial Public Class uDailyTransactions
                                             PointerTrans.BenfIdentityNo = Trim(vPart1(UBound(vPart1) - 1))
                                             PointerCommissionAmount = PointerTrans.Commission
                                         End If
-                                    ElseIf mvarCrDr = TransactionNatureEnum.Withdraw Then
+                                    ElseIf mvarCrDr = TransactionNatureEnum.Withdrawal Then
                                         ' On the withdraw side, the particulars give back the
                                         ' original auto number from field 1 and the original date
                                         ' from field 2 instead of the remittance details.
@@ -519,7 +519,7 @@ Partial Public Class uDailyTransactions
                                     If pintOrgCrDr > 3 Then
                                         Me.mvarCrDr = TransactionNatureEnum.Credit
                                     Else
-                                        Me.mvarCrDr = TransactionNatureEnum.Withdraw
+                                        Me.mvarCrDr = TransactionNatureEnum.Withdrawal
                                     End If
                                     Me.mvarVoucherType = VoucherTypesEnum.Cash
                                     Me.mvarVoucherTakenFrom = pOrgVchTakenFrom
@@ -544,7 +544,7 @@ Partial Public Class uDailyTransactions
                                             Me.mvarTrnType = TrnTypeEnum.InterBranch
                                         End If
                                         If pintOrgCrDr > 3 Then
-                                            Me.mvarCrDr = TransactionNatureEnum.Withdraw
+                                            Me.mvarCrDr = TransactionNatureEnum.Withdrawal
                                         Else
                                             Me.mvarCrDr = TransactionNatureEnum.Credit
                                         End If

@@ -111,7 +111,7 @@ Partial Public Class uDailyTransactions
             Else
                 ' Pay-order claims restore a transfer debit nature wherever mvarSaveCrDr is put
                 ' back later (237, 296, 785, 949, 1030).
-                If mvarVchType = VoucherTypesEnum.vchPayOrderClaimPayment Then mvarSaveCrDr = TransactionNatureEnum.DrTfr
+                If mvarVchType = VoucherTypesEnum.vchPayOrderClaimPayment Then mvarSaveCrDr = TransactionNatureEnum.TransferDebit
 
 
                 Dim bOThr As bAccountType = Accounts.AccountType
@@ -312,10 +312,10 @@ Partial Public Class uDailyTransactions
                                     ' the remittance account through an advice voucher (mode 3).
                                     If RemainAmtPayMode = 1 Then
                                         mvarTrnType = TransactionCodeEnum.Cash
-                                        mvarCrDr = TransactionNatureEnum.DrCash
+                                        mvarCrDr = TransactionNatureEnum.CashDebit
                                     Else
                                         mvarTrnType = TransactionCodeEnum.Transfer
-                                        mvarCrDr = TransactionNatureEnum.DrTfr
+                                        mvarCrDr = TransactionNatureEnum.TransferDebit
                                     End If
                                     mvarAcNo = mvarOD
                                     mvarVoucherType = VoucherTypesEnum.vchPaySlip
@@ -324,7 +324,7 @@ Partial Public Class uDailyTransactions
                                     If bSaved Then
                                         If RemainAmtPayMode = 2 Then
                                             mvarParticulars = "Part of Deposit Amt. Rec. on renewal = " & mvarAmountDebitCredit
-                                            mvarCrDr = TransactionNatureEnum.CrTfr
+                                            mvarCrDr = TransactionNatureEnum.TransferCredit
                                             mvarTrnType = TransactionCodeEnum.Transfer
                                             mvarAcNo = RemainAmtAcNo
                                             mvarVoucherType = VoucherTypesEnum.vchPaySlip
@@ -332,7 +332,7 @@ Partial Public Class uDailyTransactions
                                         ElseIf RemainAmtPayMode = 3 Then
                                             mvarSaveAcNo = Me.AcNo
                                             mvarParticulars = "Part of Deposit Amt. Rec. on renewal = " & mvarAmountDebitCredit
-                                            mvarCrDr = TransactionNatureEnum.CrTfr
+                                            mvarCrDr = TransactionNatureEnum.TransferCredit
                                             mvarTrnType = TransactionCodeEnum.Transfer
                                             mvarAcNo = mRemitAcno
                                             mvarVoucherType = VoucherTypesEnum.vchIntAdvice
@@ -374,7 +374,7 @@ Partial Public Class uDailyTransactions
                                     If bSaved Then
                                         If RemainAmtPayMode = 2 Then
                                             mvarParticulars = "Part of Deposit Amt. Rec. on renewal = " & mvarAmountDebitCredit
-                                            mvarCrDr = TransactionNatureEnum.CrTfr
+                                            mvarCrDr = TransactionNatureEnum.TransferCredit
                                             mvarTrnType = TransactionCodeEnum.Transfer
                                             mvarAcNo = RemainAmtAcNo
                                             mvarVoucherType = VoucherTypesEnum.vchPaySlip
@@ -384,7 +384,7 @@ Partial Public Class uDailyTransactions
                                             mvarAcNo = mRemitAcno
                                             mvarAmount = mvarAmountDebitCredit
                                             mvarParticulars = "Part of Deposit Amt. Given Back - Dep. Amt = " & mvarAmountDebitCredit
-                                            mvarCrDr = TransactionNatureEnum.CrTfr
+                                            mvarCrDr = TransactionNatureEnum.TransferCredit
                                             mvarTrnType = TransactionCodeEnum.Transfer
                                             mvarVoucherType = VoucherTypesEnum.vchIntAdvice
                                             With RemitDetails
@@ -404,7 +404,7 @@ Partial Public Class uDailyTransactions
                                 If bSaved Then
                                     ' Moves the entered amount off the deposit itself, using the
                                     ' account and deposit number captured at 225.
-                                    mvarAmount = mvarSaveAmount : mvarParticulars = "Deposit Amt. trnsf. to new deposit" : mvarAcNo = mvarMovAcNo : mvarDepositNumber = mvarMovDepNo : mvarCrDr = TransactionNatureEnum.DrTfr : mvarTrnType = TransactionCodeEnum.Cash
+                                    mvarAmount = mvarSaveAmount : mvarParticulars = "Deposit Amt. trnsf. to new deposit" : mvarAcNo = mvarMovAcNo : mvarDepositNumber = mvarMovDepNo : mvarCrDr = TransactionNatureEnum.TransferDebit : mvarTrnType = TransactionCodeEnum.Cash
                                     mvarVoucherType = VoucherTypesEnum.vchPaySlip : bSaved = InsertUpdateRecord(DataUpdateEnum.Insert)
                                 End If
                             End If
@@ -456,7 +456,7 @@ Partial Public Class uDailyTransactions
                         mvarInterestDebitToPayable = mvarAmount : mvarInterestDebitToAccount = mvarAmount : mvarAmountDebitCredit = 0
                         If mvarIntPayToAc <> 0 And mvarIntPayToAc <> mvarIntDeposit Then
                             mvarTrnType = TransactionCodeEnum.olddeposit
-                            mvarCrDr = TransactionNatureEnum.DrTfr
+                            mvarCrDr = TransactionNatureEnum.TransferDebit
                             bSaved = UpdateDailyTransaction(mIndex)
                             If bSaved = False Then
                                 SaveDepositTransactionForOverdue = False
@@ -481,7 +481,7 @@ Partial Public Class uDailyTransactions
                         If mvarRenewAmtFromIntPayable > 0 Then
                             mvarDueInstMatur = mvarAmount
                             mvarAmount = mvarRenewAmtFromIntPayable
-                            mvarCrDr = TransactionNatureEnum.DrTfr
+                            mvarCrDr = TransactionNatureEnum.TransferDebit
                             mvarTrnType = TransactionCodeEnum.Transfer
                             mvarVoucherType = VoucherTypesEnum.vchPaySlip
 
@@ -519,11 +519,11 @@ Partial Public Class uDailyTransactions
                                 ' Mode 3 keeps the nature last set above. Transaction type is 1
                                 ' for cash natures and 3 otherwise.
                                 If RemainAmtPayMode = 1 Then
-                                    mvarCrDr = TransactionNatureEnum.DrCash
+                                    mvarCrDr = TransactionNatureEnum.CashDebit
                                 ElseIf RemainAmtPayMode = 2 Then
-                                    mvarCrDr = TransactionNatureEnum.DrTfr
+                                    mvarCrDr = TransactionNatureEnum.TransferDebit
                                 End If
-                                If mvarCrDr = TransactionNatureEnum.CrCash Or mvarCrDr = TransactionNatureEnum.DrCash Then
+                                If mvarCrDr = TransactionNatureEnum.CashCredit Or mvarCrDr = TransactionNatureEnum.CashDebit Then
                                     mvarTrnType = 1
                                 Else
                                     mvarTrnType = 3
@@ -540,7 +540,7 @@ Partial Public Class uDailyTransactions
 
                                 If bSaved Then
                                     If RemainAmtPayMode = 2 Then
-                                        mvarCrDr = TransactionNatureEnum.CrTfr
+                                        mvarCrDr = TransactionNatureEnum.TransferCredit
                                         mvarTrnType = TransactionCodeEnum.Transfer
                                         mvarVoucherType = VoucherTypesEnum.vchPaySlip
                                         mvarAcNo = RemainAmtAcNo
@@ -548,7 +548,7 @@ Partial Public Class uDailyTransactions
                                         bSaved = InsertUpdateRecord(DataUpdateEnum.Insert)
                                     ElseIf RemainAmtPayMode = 3 Then
                                         mvarSaveAcNo = Me.AcNo
-                                        mvarCrDr = TransactionNatureEnum.CrTfr
+                                        mvarCrDr = TransactionNatureEnum.TransferCredit
                                         mvarTrnType = TransactionCodeEnum.Transfer
                                         mvarVoucherType = VoucherTypesEnum.vchIntAdvice
                                         mvarAcNo = mRemitAcno
@@ -577,7 +577,7 @@ Partial Public Class uDailyTransactions
                                 If mvarInterestDebitToPayable > 0 Or (mvarAmount <> 0 And mvarIntPayToAc <> 0 _
                                      And mvarIntPayToAc <> mvarIntDeposit) Then
                                     If mvarInterestDebitToPayable <> 0 Then mvarAmount = mvarInterestDebitToPayable
-                                    mvarCrDr = TransactionNatureEnum.DrTfr
+                                    mvarCrDr = TransactionNatureEnum.TransferDebit
                                     mvarTrnType = TransactionCodeEnum.olddeposit
 
                                     mvarAcNo = mvarMovAcNo
@@ -608,11 +608,11 @@ Partial Public Class uDailyTransactions
                             If mvarAmount <> 0 Then
 
                                 If RemainAmtPayMode = 1 Then
-                                    mvarCrDr = TransactionNatureEnum.DrCash
+                                    mvarCrDr = TransactionNatureEnum.CashDebit
                                 ElseIf RemainAmtPayMode = 2 Then
-                                    mvarCrDr = TransactionNatureEnum.DrTfr
+                                    mvarCrDr = TransactionNatureEnum.TransferDebit
                                 End If
-                                If mvarCrDr = TransactionNatureEnum.CrCash Or mvarCrDr = TransactionNatureEnum.DrCash Then
+                                If mvarCrDr = TransactionNatureEnum.CashCredit Or mvarCrDr = TransactionNatureEnum.CashDebit Then
                                     mvarTrnType = 1
                                 Else
                                     mvarTrnType = 3
@@ -628,7 +628,7 @@ Partial Public Class uDailyTransactions
 
                                 If bSaved Then
                                     If RemainAmtPayMode = 2 Then
-                                        mvarCrDr = TransactionNatureEnum.CrTfr
+                                        mvarCrDr = TransactionNatureEnum.TransferCredit
                                         mvarTrnType = TransactionCodeEnum.Transfer
                                         mvarVoucherType = VoucherTypesEnum.vchPaySlip
                                         mvarAcNo = RemainAmtAcNo
@@ -639,7 +639,7 @@ Partial Public Class uDailyTransactions
                                         bSaved = InsertUpdateRecord(DataUpdateEnum.Insert)
                                     ElseIf RemainAmtPayMode = 3 Then
                                         mvarSaveAcNo = Me.AcNo
-                                        mvarCrDr = TransactionNatureEnum.CrTfr
+                                        mvarCrDr = TransactionNatureEnum.TransferCredit
                                         mvarTrnType = TransactionCodeEnum.Transfer
                                         mvarVoucherType = VoucherTypesEnum.vchIntAdvice
                                         mvarAcNo = mRemitAcno
@@ -688,7 +688,7 @@ Partial Public Class uDailyTransactions
                             If RemainAmtPayMode <> 1 Then
                                 If mvarAmount < ExcessInterest And ExcessInterest <> 0 Then
                                     If mvarAmount <> 0 Then
-                                        mvarCrDr = TransactionNatureEnum.DrTfr
+                                        mvarCrDr = TransactionNatureEnum.TransferDebit
                                         If mvarIntPayToAc <> 0 And mvarIntPayToAc <> mvarIntDeposit Then
                                             mvarTrnType = TransactionCodeEnum.olddeposit
                                         Else
@@ -704,7 +704,7 @@ Partial Public Class uDailyTransactions
                             Else
                                 If (mvarIntPayToAc <> 0 And mvarIntPayToAc <> mvarIntDeposit) And mvarAmount <> 0 And mvarAmount < ExcessInterest Then
                                     If mvarAmount < ExcessInterest And ExcessInterest <> 0 Then
-                                        mvarCrDr = TransactionNatureEnum.DrTfr
+                                        mvarCrDr = TransactionNatureEnum.TransferDebit
                                         If mvarIntPayToAc <> 0 And mvarIntPayToAc <> mvarIntDeposit Then
                                             mvarTrnType = TransactionCodeEnum.olddeposit
                                         Else
@@ -770,7 +770,7 @@ Partial Public Class uDailyTransactions
                         ' deposit as an old-deposit entry. The matching credit to TDS payable is
                         ' at 1083.
                         If mvarTaxAmount <> 0 Then
-                            mvarCrDr = TransactionNatureEnum.DrTfr
+                            mvarCrDr = TransactionNatureEnum.TransferDebit
                             mvarParticulars = "TDS Amount For A/c " & mvarMovAcNo & "\" & mvarMovDepNo
                             If .IsPreMature Then
                                 ' For a premature payout whose premature interest exceeds the
@@ -826,7 +826,7 @@ Partial Public Class uDailyTransactions
                             Else
                                 mvarAcNo = mvarMovAcNo : mvarDepositNumber = mvarMovDepNo : mvarTrnType = TransactionCodeEnum.olddeposit
                             End If
-                            mvarCrDr = TransactionNatureEnum.CrTfr : mvarAmount = mvarInterestCreditToAccount : mvarAuto = 0 : mvarVoucherType = VoucherTypesEnum.vchPaySlip : mvarParticulars = "Interest Amount " & mvarMovAcNo & "\" & mvarMovDepNo
+                            mvarCrDr = TransactionNatureEnum.TransferCredit : mvarAmount = mvarInterestCreditToAccount : mvarAuto = 0 : mvarVoucherType = VoucherTypesEnum.vchPaySlip : mvarParticulars = "Interest Amount " & mvarMovAcNo & "\" & mvarMovDepNo
                             bSaved = InsertUpdateRecord(DataUpdateEnum.Insert)
 
                             mvarAuto = 0
@@ -862,7 +862,7 @@ Partial Public Class uDailyTransactions
                                     ' and type.
                                     If .InterestAmount > .InterestPaid And Accounts.DepositMaster.PreMatureInterest < .InterestPaid And .IsPreMature Then
                                         mvarTrnType = TransactionCodeEnum.Transfer
-                                        mvarCrDr = TransactionNatureEnum.DrTfr
+                                        mvarCrDr = TransactionNatureEnum.TransferDebit
                                     Else
                                         mvarTrnType = mvarSaveTrnType
                                         mvarCrDr = mvarSaveCrDr
@@ -870,7 +870,7 @@ Partial Public Class uDailyTransactions
                                 Else
                                     mvarAcNo = mvarOT
                                     mvarTrnType = TransactionCodeEnum.Transfer
-                                    mvarCrDr = TransactionNatureEnum.DrTfr
+                                    mvarCrDr = TransactionNatureEnum.TransferDebit
                                 End If
 
                                 ' A negative net means PL took more than was debited to the
@@ -900,7 +900,7 @@ Partial Public Class uDailyTransactions
                                     mvarVoucherType = mvarVchType
                                 End If
                                 If mvarInterestCreditToPL <> 0 Then
-                                    mvarCrDr = TransactionNatureEnum.DrTfr : If mvarTrnType <> TransactionCodeEnum.olddeposit Then mvarTrnType = TransactionCodeEnum.Transfer
+                                    mvarCrDr = TransactionNatureEnum.TransferDebit : If mvarTrnType <> TransactionCodeEnum.olddeposit Then mvarTrnType = TransactionCodeEnum.Transfer
                                     mvarParticulars = "Int Rev to PL" : mvarAmount = mvarInterestCreditToPL
                                     If mvarAmount > 0 Then
                                         mvarAuto = 0
@@ -916,7 +916,7 @@ RoundInterestDebitToAccount:
                         ' Principal debited from the account is posted last in this group;
                         ' RoundInterestDebitToAccount also lands here.
                         If mvarAmountDebitToAccount <> 0 Then
-                            mvarCrDr = TransactionNatureEnum.DrTfr : mvarTrnType = TransactionCodeEnum.PenPayable : mvarAmount = mvarAmountDebitToAccount
+                            mvarCrDr = TransactionNatureEnum.TransferDebit : mvarTrnType = TransactionCodeEnum.PenPayable : mvarAmount = mvarAmountDebitToAccount
                             If mvarAmount > 0 Then
                                 mvarAuto = 0
                                 mvarVoucherType = VoucherTypesEnum.vchPaySlip
@@ -990,7 +990,7 @@ RoundInterestDebitToAccount:
                                     mvarAcNo = IIf(IsDBNull(.InterestPaidAccount), 0, .InterestPaidAccount)
                                     mvarParticulars = "Excess Interest Payment  " & mvarMovAcNo & "\" & mvarMovDepNo
                                     mvarTrnType = TransactionCodeEnum.Cash : mvarAmount = ExcessInterest
-                                    mvarCrDr = TransactionNatureEnum.DrTfr : mvarTrnType = TransactionCodeEnum.Transfer
+                                    mvarCrDr = TransactionNatureEnum.TransferDebit : mvarTrnType = TransactionCodeEnum.Transfer
                                     bSaved = InsertUpdateRecord(DataUpdateEnum.Insert)
 
 
@@ -1015,7 +1015,7 @@ RoundInterestDebitToAccount:
                                         End If
 
 
-                                        mvarCrDr = TransactionNatureEnum.DrTfr : mvarTrnType = TransactionCodeEnum.Transfer
+                                        mvarCrDr = TransactionNatureEnum.TransferDebit : mvarTrnType = TransactionCodeEnum.Transfer
                                         If mvarAmount <> 0 Then bSaved = InsertUpdateRecord(DataUpdateEnum.Insert)
 
                                     Else
@@ -1035,14 +1035,14 @@ RoundInterestDebitToAccount:
                                             End If
 
                                             If RemainAmtPayMode = 2 Then
-                                                mvarCrDr = TransactionNatureEnum.CrTfr
+                                                mvarCrDr = TransactionNatureEnum.TransferCredit
                                                 mvarTrnType = TransactionCodeEnum.Transfer
                                                 mvarAcNo = RemainAmtAcNo
                                                 mvarParticulars = "Excess Interest Received for deposit " & mvarMovAcNo
                                                 If mvarAmount <> 0 Then bSaved = InsertUpdateRecord(DataUpdateEnum.Insert)
                                             ElseIf RemainAmtPayMode = 3 Then
                                                 mvarSaveAcNo = Me.AcNo
-                                                mvarCrDr = TransactionNatureEnum.CrTfr
+                                                mvarCrDr = TransactionNatureEnum.TransferCredit
                                                 mvarTrnType = TransactionCodeEnum.Transfer
                                                 mvarAcNo = mRemitAcno
                                                 mvarVoucherType = VoucherTypesEnum.vchIntAdvice
@@ -1069,7 +1069,7 @@ RoundInterestDebitToAccount:
                                 ' net payout is then debited back from the deposit, or from mvarOT
                                 ' and the deposit when there is no separate payable GL.
                                 mvarParticulars = String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0294"), CStr(mvarMovAcNo), CStr(mvarMovDepNo))
-                                mvarAmount = ExcessInterest : mvarCrDr = TransactionNatureEnum.CrTfr
+                                mvarAmount = ExcessInterest : mvarCrDr = TransactionNatureEnum.TransferCredit
 
                                 If mvarIntPayToAc <> 0 And mvarIntPayToAc <> mvarIntDeposit Then
                                     mvarAcNo = mvarOT : mvarTrnType = TransactionCodeEnum.Transfer
@@ -1095,12 +1095,12 @@ RoundInterestDebitToAccount:
                                     End If
 
                                     If mvarIntPayToAc <> 0 And mvarIntPayToAc <> mvarIntDeposit Then
-                                        mvarAcNo = mvarMovAcNo : mvarDepositNumber = mvarMovDepNo : mvarTrnType = TransactionCodeEnum.olddeposit : mvarCrDr = TransactionNatureEnum.DrTfr
+                                        mvarAcNo = mvarMovAcNo : mvarDepositNumber = mvarMovDepNo : mvarTrnType = TransactionCodeEnum.olddeposit : mvarCrDr = TransactionNatureEnum.TransferDebit
                                         If mvarAmount <> 0 Then bSaved = InsertUpdateRecord(DataUpdateEnum.Insert)
                                     Else
-                                        mvarAcNo = mvarOT : mvarCrDr = TransactionNatureEnum.DrTfr : mvarTrnType = TransactionCodeEnum.Transfer
+                                        mvarAcNo = mvarOT : mvarCrDr = TransactionNatureEnum.TransferDebit : mvarTrnType = TransactionCodeEnum.Transfer
                                         If mvarAmount <> 0 Then bSaved = InsertUpdateRecord(DataUpdateEnum.Insert)
-                                        mvarAcNo = mvarMovAcNo : mvarTrnType = TransactionCodeEnum.olddeposit : mvarDepositNumber = mvarMovDepNo : mvarCrDr = TransactionNatureEnum.DrTfr
+                                        mvarAcNo = mvarMovAcNo : mvarTrnType = TransactionCodeEnum.olddeposit : mvarDepositNumber = mvarMovDepNo : mvarCrDr = TransactionNatureEnum.TransferDebit
                                         If mvarAmount <> 0 Then bSaved = InsertUpdateRecord(DataUpdateEnum.Insert)
                                     End If
                                 End If
@@ -1163,7 +1163,7 @@ RoundInterestDebitToAccount:
                             If mvarInterestCreditToPayable <> 0 Or mvarExcessInterestCreditToPayable <> 0 Then
                                 If mvarIntPayToAc <> 0 Then
                                     If oAcc.IsAccountExists(mvarIntPayToAc) Then
-                                        mvarAcNo = mvarOT : mvarDepositNumber = 0 : mvarAcType = gAccountType(mvarAcNo) : mvarCrDr = TransactionNatureEnum.CrTfr : mvarTrnType = TransactionCodeEnum.Transfer
+                                        mvarAcNo = mvarOT : mvarDepositNumber = 0 : mvarAcType = gAccountType(mvarAcNo) : mvarCrDr = TransactionNatureEnum.TransferCredit : mvarTrnType = TransactionCodeEnum.Transfer
                                         If mvarInterestCreditToPayable Then
                                             mvarAmount = mvarInterestCreditToPayable : mvarAuto = 0
                                             bSaved = InsertUpdateRecord(DataUpdateEnum.Insert)
@@ -1202,7 +1202,7 @@ RoundInterestDebitToAccount:
                                             ' Cash payout of mvarPrevInt first, without a token on
                                             ' the remainder. Any balance of the payable debit is
                                             ' then posted with the saved nature at 1031.
-                                            mvarCrDr = TransactionNatureEnum.DrCash : mvarTrnType = TransactionCodeEnum.Cash
+                                            mvarCrDr = TransactionNatureEnum.CashDebit : mvarTrnType = TransactionCodeEnum.Cash
                                             If mvarPrevInt <= mvarInterestDebitToPayable Then
                                                 mvarAmount = mvarPrevInt
                                                 If mvarAmount > 0 Then mvarAuto = 0 : bSaved = InsertUpdateRecord(DataUpdateEnum.Insert)
@@ -1217,7 +1217,7 @@ RoundInterestDebitToAccount:
                                         mvarCrDr = mvarSaveCrDr : mvarTrnType = mvarSaveTrnType
                                         If mvarAmount > 0 Then mvarAuto = 0 : bSaved = InsertUpdateRecord(DataUpdateEnum.Insert)
                                         If mvarInterestCreditToPL <> 0 Then
-                                            mvarCrDr = TransactionNatureEnum.DrTfr : mvarTrnType = TransactionCodeEnum.Transfer
+                                            mvarCrDr = TransactionNatureEnum.TransferDebit : mvarTrnType = TransactionCodeEnum.Transfer
                                             mvarAmount = mvarInterestCreditToPL
                                             If mvarAmount > 0 Then
                                                 mvarAuto = 0
@@ -1228,7 +1228,7 @@ ExcessInterestDebit:
                                         If mvarExcessInterestDebitToPayable <> 0 Then
                                             ' Single-line If with Else: mode 1 debits cash, any
                                             ' other mode debits by transfer.
-                                            If RemainAmtPayMode = 1 Then mvarCrDr = TransactionNatureEnum.DrCash : mvarTrnType = TransactionCodeEnum.Cash Else mvarCrDr = TransactionNatureEnum.DrTfr : mvarTrnType = TransactionCodeEnum.Transfer
+                                            If RemainAmtPayMode = 1 Then mvarCrDr = TransactionNatureEnum.CashDebit : mvarTrnType = TransactionCodeEnum.Cash Else mvarCrDr = TransactionNatureEnum.TransferDebit : mvarTrnType = TransactionCodeEnum.Transfer
                                             mvarAmount = mvarExcessInterestDebitToPayable
                                             If mvarAmount > 0 Then
                                                 mvarAuto = 0
@@ -1253,7 +1253,7 @@ ExcessInterestDebit:
                                         mvarDepositNumber = 0 : mvarAcType = gAccountType(mvarAcNo)
                                         mvarTrnType = TransactionCodeEnum.Transfer
                                         If mvarInterestProvisionCreditToPayable <> 0 Then
-                                            mvarCrDr = TransactionNatureEnum.CrTfr : mvarAmount = mvarInterestProvisionCreditToPayable : mvarAuto = 0 : mvarVoucherType = VoucherTypesEnum.vchPaySlip : bSaved = InsertUpdateRecord(DataUpdateEnum.Insert)
+                                            mvarCrDr = TransactionNatureEnum.TransferCredit : mvarAmount = mvarInterestProvisionCreditToPayable : mvarAuto = 0 : mvarVoucherType = VoucherTypesEnum.vchPaySlip : bSaved = InsertUpdateRecord(DataUpdateEnum.Insert)
 
                                             'Deposit Account interest accure provision
                                             mvarAcNo = mvarMovAcNo
@@ -1266,8 +1266,8 @@ ExcessInterestDebit:
                                     If oAcc.IsAccountExists(mvarOT) Then
                                         mvarAcNo = mvarOT : mvarDepositNumber = 0 : mvarAcType = gAccountType(mvarOT)
                                         mvarTrnType = TransactionCodeEnum.Transfer
-                                        If mvarInterestProvisionCreditToPayable <> 0 Then mvarCrDr = TransactionNatureEnum.CrTfr : mvarAmount = mvarInterestProvisionCreditToPayable : mvarAuto = 0 : mvarVoucherType = VoucherTypesEnum.vchPaySlip : bSaved = InsertUpdateRecord(DataUpdateEnum.Insert)
-                                        If mvarInterestProvisionDebitToPayable <> 0 Then mvarCrDr = TransactionNatureEnum.DrTfr : mvarAmount = mvarInterestProvisionDebitToPayable : mvarAuto = 0 : mvarVoucherType = VoucherTypesEnum.vchPaySlip : bSaved = InsertUpdateRecord(DataUpdateEnum.Insert)
+                                        If mvarInterestProvisionCreditToPayable <> 0 Then mvarCrDr = TransactionNatureEnum.TransferCredit : mvarAmount = mvarInterestProvisionCreditToPayable : mvarAuto = 0 : mvarVoucherType = VoucherTypesEnum.vchPaySlip : bSaved = InsertUpdateRecord(DataUpdateEnum.Insert)
+                                        If mvarInterestProvisionDebitToPayable <> 0 Then mvarCrDr = TransactionNatureEnum.TransferDebit : mvarAmount = mvarInterestProvisionDebitToPayable : mvarAuto = 0 : mvarVoucherType = VoucherTypesEnum.vchPaySlip : bSaved = InsertUpdateRecord(DataUpdateEnum.Insert)
                                     End If
                                 End If
                             End If
@@ -1277,7 +1277,7 @@ ExcessInterestDebit:
                         ' balances the two debits at 655-687.
                         If mvarTaxAmount <> 0 Then
                             If mvarTDSPayToAc <> 0 AndAlso oAcc.IsAccountExists(mvarTDSPayToAc) Then
-                                mvarAcNo = mvarTDSPayToAc : mvarDepositNumber = 0 : mvarAcType = gAccountType(mvarAcNo) : mvarCrDr = TransactionNatureEnum.CrTfr : mvarTrnType = TransactionCodeEnum.Transfer : mvarAmount = mvarTaxAmount : mvarAuto = 0 : mvarVoucherType = VoucherTypesEnum.vchPaySlip : bSaved = InsertUpdateRecord(DataUpdateEnum.Insert)
+                                mvarAcNo = mvarTDSPayToAc : mvarDepositNumber = 0 : mvarAcType = gAccountType(mvarAcNo) : mvarCrDr = TransactionNatureEnum.TransferCredit : mvarTrnType = TransactionCodeEnum.Transfer : mvarAmount = mvarTaxAmount : mvarAuto = 0 : mvarVoucherType = VoucherTypesEnum.vchPaySlip : bSaved = InsertUpdateRecord(DataUpdateEnum.Insert)
                             End If
                         End If
 
@@ -1286,10 +1286,10 @@ ExcessInterestDebit:
                         If (mvarIntPaidToAc <> 0 And (mvarInterestCreditToPL <> 0 Or mvarInterestDebitToPL <> 0 Or mvarInterestProvisionCreditToPL <> 0 Or mvarInterestProvisionDebitToPL <> 0)) _
                                 AndAlso oAcc.IsAccountExists(mvarIntPaidToAc) Then
                             mvarAcNo = mvarIntPaidToAc : mvarDepositNumber = 0 : mvarAcType = gAccountType(mvarAcNo) : mvarTrnType = TransactionCodeEnum.PenPayable : mvarVoucherType = VoucherTypesEnum.vchPaySlip
-                            If mvarInterestCreditToPL <> 0 Then mvarCrDr = TransactionNatureEnum.CrTfr : mvarAmount = mvarInterestCreditToPL : mvarAuto = 0 : bSaved = InsertUpdateRecord(DataUpdateEnum.Insert)
-                            If mvarInterestDebitToPL <> 0 Then mvarCrDr = TransactionNatureEnum.DrTfr : mvarAmount = mvarInterestDebitToPL : mvarAuto = 0 : bSaved = InsertUpdateRecord(DataUpdateEnum.Insert)
-                            If mvarInterestProvisionCreditToPL <> 0 Then mvarCrDr = TransactionNatureEnum.CrTfr : mvarAmount = mvarInterestProvisionCreditToPL : mvarAuto = 0 : bSaved = InsertUpdateRecord(DataUpdateEnum.Insert)
-                            If mvarInterestProvisionDebitToPL <> 0 Then mvarCrDr = TransactionNatureEnum.DrTfr : mvarAmount = mvarInterestProvisionDebitToPL : mvarAuto = 0 : bSaved = InsertUpdateRecord(DataUpdateEnum.Insert)
+                            If mvarInterestCreditToPL <> 0 Then mvarCrDr = TransactionNatureEnum.TransferCredit : mvarAmount = mvarInterestCreditToPL : mvarAuto = 0 : bSaved = InsertUpdateRecord(DataUpdateEnum.Insert)
+                            If mvarInterestDebitToPL <> 0 Then mvarCrDr = TransactionNatureEnum.TransferDebit : mvarAmount = mvarInterestDebitToPL : mvarAuto = 0 : bSaved = InsertUpdateRecord(DataUpdateEnum.Insert)
+                            If mvarInterestProvisionCreditToPL <> 0 Then mvarCrDr = TransactionNatureEnum.TransferCredit : mvarAmount = mvarInterestProvisionCreditToPL : mvarAuto = 0 : bSaved = InsertUpdateRecord(DataUpdateEnum.Insert)
+                            If mvarInterestProvisionDebitToPL <> 0 Then mvarCrDr = TransactionNatureEnum.TransferDebit : mvarAmount = mvarInterestProvisionDebitToPL : mvarAuto = 0 : bSaved = InsertUpdateRecord(DataUpdateEnum.Insert)
                         End If
 
                         mvarAcNo = mvarMovAcNo

@@ -287,7 +287,7 @@ Partial Public Class uDailyTransactions
                         ' The contra row drops the cheque number but keeps the cheque date.
                         mvarChequeNumber = 0
                         mvarCrDr = intCrDr
-                        mvarTrnType = TransactionTypesEnum.InterBranchVoucher
+                        mvarTrnType = TransactionTypesEnum.InterBranch
 
                         mvarVoucherType = VoucherTypesEnum.Contra
                         mvarVoucherTakenFrom = lngVchTaken
@@ -555,7 +555,7 @@ Partial Public Class uDailyTransactions
                                     End If
                                 End If
 
-                                If CrDr <= TransactionNatureEnum.TrTransfer Then
+                                If CrDr <= TransactionNatureEnum.Transfer Then
                                     curTodaysDebitAmt = New dAccountMaster().GetTodaysCreditTotal(dblInterODAcNo)
 
                                     If Val(dtRisk.Rows(0).Item("RiskCategoryCr").ToString) < 3 And Val(dtRisk.Rows(0).Item("CrMonthlyTurnOver").ToString) + curTodaysDebitAmt > objRiskPara.CrHighRiskAmount Then
@@ -748,7 +748,7 @@ Partial Public Class uDailyTransactions
                                                 End If
                                             End If
 
-                                            If CrDr <= TransactionNatureEnum.TrTransfer Then
+                                            If CrDr <= TransactionNatureEnum.Transfer Then
                                                 curTodaysDebitAmt = New dAccountMaster().GetTodaysCreditTotal(dblInterODAcNo)
 
                                                 If TrnProcessType = TransProcessEnum.AuthorisationTransPassing Then
@@ -886,7 +886,7 @@ Partial Public Class uDailyTransactions
                             ' This applies only to a coin-passing update of a monthly-income
                             ' GL with a non-zero cheque and a nature above TrTransfer. The
                             ' cheque details are written before the deposit master.
-                            If objAc.GLPL.IsMonthlyIncomeGL = YesNoEnum.Yes And mvarCrDr > TransactionNatureEnum.TrTransfer And Not mvarChequeNumber = 0 And UpdateMode = DataUpdateEnum.Update And TrnProcessType = TransProcessEnum.CoinTran And Me(mvarAcNo) = 1 Then
+                            If objAc.GLPL.IsMonthlyIncomeGL = YesNoEnum.Yes And mvarCrDr > TransactionNatureEnum.Transfer And Not mvarChequeNumber = 0 And UpdateMode = DataUpdateEnum.Update And TrnProcessType = TransProcessEnum.CoinTran And Me(mvarAcNo) = 1 Then
 
                                 objTrans.updateForwardintChqDetails(CDate(mvarTrnDate), mvarAcNo, mvarChequeNumber, mvarSupervisor)
 

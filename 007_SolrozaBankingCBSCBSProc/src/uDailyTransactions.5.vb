@@ -48,7 +48,7 @@ Partial Public Class uDailyTransactions
 			' Natures outside these two groups fall to Case Else and keep the True result already
 			' reached.
 			Select Case CrDr
-				Case Enums.EnumClass.TransactionNatureEnum.enmCash, Enums.EnumClass.TransactionNatureEnum.enmClearing, Enums.EnumClass.TransactionNatureEnum.enmTransfer
+				Case Enums.EnumClass.TransactionNatureEnum.Cash, Enums.EnumClass.TransactionNatureEnum.Clearing, Enums.EnumClass.TransactionNatureEnum.Transfer
 					IsValid = IsValidCredits
 				Case Enums.EnumClass.TransactionNatureEnum.enmReverseCash, Enums.EnumClass.TransactionNatureEnum.enmReverseTransfer, Enums.EnumClass.TransactionNatureEnum.enmReverseClearing
 					IsValid = IsValidDebits
@@ -117,7 +117,7 @@ IsValidErr:
 				isValidGeneral = False
 			End If
 			' Relies on the valid natures lying between enmCash and enmReverseCash in the enum.
-			If CrDr < Enums.EnumClass.TransactionNatureEnum.enmCash Or CrDr > Enums.EnumClass.TransactionNatureEnum.enmReverseCash Then
+			If CrDr < Enums.EnumClass.TransactionNatureEnum.Cash Or CrDr > Enums.EnumClass.TransactionNatureEnum.enmReverseCash Then
 				ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0006") & "|"
 				isValidGeneral = False
 			End If
@@ -144,7 +144,7 @@ IsValidErr:
 			MaxPANAmtForCashDeposit = objBankParameters.PANCashAmount
 
 			' IsPANNoReqd is only ever set to True here and is not cleared by this method.
-			If CrDr = Enums.EnumClass.TransactionNatureEnum.enmCash And VoucherType = Enums.EnumClass.VoucherTypesEnum.cCRVoucher Then
+			If CrDr = Enums.EnumClass.TransactionNatureEnum.Cash And VoucherType = Enums.EnumClass.VoucherTypesEnum.cCRVoucher Then
 				If TrnProcessType = Enums.EnumClass.TransProcessEnum.cEntered Then
 					If objBankParameters.PANNoRequired = Enums.EnumClass.YesNoEnum.Yes Then
 						IsPANNoReqd = True

@@ -69,7 +69,7 @@ Partial Public Class uDailyTransactions
                         Case AccountStatusEnum.Freezed
                             ' A frozen account rejects all three debit natures except TrnType 15.
                             ' Credits still pass.
-                            If ((CrDr = TransactionNatureEnum.TransferDebit Or CrDr = TransactionNatureEnum.ContraDebit Or CrDr = TransactionNatureEnum.DebitTransaction) And (Not (TrnType = 15))) Then
+                            If ((CrDr = TransactionNatureEnum.TransferDebit Or CrDr = TransactionNatureEnum.ContraDebit Or CrDr = TransactionNatureEnum.Debit) And (Not (TrnType = 15))) Then
                                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0486") & "|"
                                 isValid = False
                             End If
@@ -105,13 +105,13 @@ Partial Public Class uDailyTransactions
                         If .BaseType = 1 AndAlso .GLPL.TrnAllow <> 0 Then
                             ObjGLPL = New bBranchGLPL
                             If ObjGLPL.GetRecord(BranchCode, AcNo) Then
-                                If .GLPL.TrnAllow = 2 And (CrDr = TransactionNatureEnum.TransferCredit Or CrDr = TransactionNatureEnum.ContraCredit Or CrDr = TransactionNatureEnum.CreditTransaction) Then
+                                If .GLPL.TrnAllow = 2 And (CrDr = TransactionNatureEnum.TransferCredit Or CrDr = TransactionNatureEnum.ContraCredit Or CrDr = TransactionNatureEnum.Credit) Then
                                     If ObjGLPL.ClosingBalance + Amount > 0 Then
                                         ErrorStr = ErrorStr & "Credit balance not allow in this account |"
                                         isValid = False
                                         Exit Function
                                     End If
-                                ElseIf .GLPL.TrnAllow = 1 And (CrDr = TransactionNatureEnum.TransferDebit Or CrDr = TransactionNatureEnum.ContraDebit Or CrDr = TransactionNatureEnum.DebitTransaction) Then
+                                ElseIf .GLPL.TrnAllow = 1 And (CrDr = TransactionNatureEnum.TransferDebit Or CrDr = TransactionNatureEnum.ContraDebit Or CrDr = TransactionNatureEnum.Debit) Then
                                     If ObjGLPL.ClosingBalance - Amount < 0 Then
                                         ErrorStr = ErrorStr & "Debit balance not allow in this account |"
                                         isValid = False
@@ -127,13 +127,13 @@ Partial Public Class uDailyTransactions
                         If .BaseType = 1 AndAlso .GLPL.BalanceAllow <> 0 Then
                             objBranchGLPL = New bBranchGLPL
                             If objBranchGLPL.GetRecord(BranchCode, AcNo) Then
-                                If .GLPL.BalanceAllow = 2 And (CrDr = TransactionNatureEnum.TransferCredit Or CrDr = TransactionNatureEnum.ContraCredit Or CrDr = TransactionNatureEnum.CreditTransaction) Then
+                                If .GLPL.BalanceAllow = 2 And (CrDr = TransactionNatureEnum.TransferCredit Or CrDr = TransactionNatureEnum.ContraCredit Or CrDr = TransactionNatureEnum.Credit) Then
                                     If objBranchGLPL.ClosingBalance + Amount > 0 Then
                                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0657") & "|"
                                         isValid = False
                                         Exit Function
                                     End If
-                                ElseIf .GLPL.BalanceAllow = 1 And (CrDr = TransactionNatureEnum.TransferDebit Or CrDr = TransactionNatureEnum.ContraDebit Or CrDr = TransactionNatureEnum.DebitTransaction) Then
+                                ElseIf .GLPL.BalanceAllow = 1 And (CrDr = TransactionNatureEnum.TransferDebit Or CrDr = TransactionNatureEnum.ContraDebit Or CrDr = TransactionNatureEnum.Debit) Then
                                     If objBranchGLPL.ClosingBalance - Amount < 0 Then
                                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0658") & "|"
                                         isValid = False
@@ -211,9 +211,9 @@ Partial Public Class uDailyTransactions
                                 Case VoucherTypesEnum.Cash
                                     If VoucherTakenFrom <> ModuleTypesEnum.ClearingModule Then
                                         If .GLPL.AccountNature = 5 Then
-                                            If CrDr = TransactionNatureEnum.TransferCredit Or CrDr = TransactionNatureEnum.CreditTransaction Then
+                                            If CrDr = TransactionNatureEnum.TransferCredit Or CrDr = TransactionNatureEnum.Credit Then
                                                 WarningMessages = WarningMessages & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0043") & "|"
-                                            ElseIf CrDr = TransactionNatureEnum.TransferDebit Or CrDr = TransactionNatureEnum.DebitTransaction Then
+                                            ElseIf CrDr = TransactionNatureEnum.TransferDebit Or CrDr = TransactionNatureEnum.Debit Then
                                                 WarningMessages = WarningMessages & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0043") & "|"
                                             Else
                                                 isValid = False
@@ -327,7 +327,7 @@ Partial Public Class uDailyTransactions
                                 ' Relies on enum order: natures up to CreditTransaction count as
                                 ' credits and higher values as debits. Here only credits to loan
                                 ' accounts get the balance short check.
-                                If mvarCrDr <= TransactionNatureEnum.CreditTransaction And .BaseType = BaseTypeEnum.cusAccountLoan Then
+                                If mvarCrDr <= TransactionNatureEnum.Credit And .BaseType = BaseTypeEnum.cusAccountLoan Then
                                     If Not (IsValidForBalanceShort(False)) Then
                                         isValid = False
                                     End If
@@ -337,7 +337,7 @@ Partial Public Class uDailyTransactions
                             ' Debits always get the balance short check. The only exception is the
                             ' loan issue due transaction types on margin or loan accounts for the
                             ' two bank natures named below.
-                            If mvarCrDr > TransactionNatureEnum.CreditTransaction Then
+                            If mvarCrDr > TransactionNatureEnum.Credit Then
                                 'To stop the balance short validation for bankers payment post
                                 If ((BankNature = BankNatureEnum.StandardChartered Or BankNature = BankNatureEnum.MCoreCoOperativeBank) And (.BaseType = BaseTypeEnum.CusAccountMargin Or .BaseType = BaseTypeEnum.cusAccountLoan) And (mvarTrnType = TransactionTypeEnum.LoanIssueDue Or mvarTrnType = TransactionTypeEnum.LoanIssueWithMarginDue)) Then
                                 Else
@@ -444,7 +444,7 @@ Partial Public Class uDailyTransactions
                     End If
                 End If
                 'Transaction Amount is more than available off line limit Then
-                If mvarCrDr > TransactionNatureEnum.CreditTransaction And (AvailableOffLimits - mvarAmount) < -0.001 Then
+                If mvarCrDr > TransactionNatureEnum.Credit And (AvailableOffLimits - mvarAmount) < -0.001 Then
                     WarningMessages = WarningMessages & "Exceeding Offline Limit BY     " & VB6.Format(Math.Abs(AvailableOffLimits - mvarAmount), "##########0.00") & "|"
                     IsValidForOffLine = False
                     Exit Function

@@ -456,7 +456,7 @@ NextSrl2:
                 End If
             End If
             ' The withdrawal limits apply only for CrDr values above trnCredit.
-            If CrDr > TransactionNatureEnum.trnCredit Then
+            If CrDr > TransactionNatureEnum.Credit Then
                 'chk the minimum limit for individual withdrawal limit
                 If Accounts.BaseType = BaseTypeEnum.BaseSB OrElse Accounts.BaseType = BaseTypeEnum.BaseCA Then
                     If Accounts.AccountMaster.DailyWithLimit > 0 AndAlso mvarAmount < Accounts.AccountMaster.DailyWithLimit Then
@@ -481,11 +481,11 @@ NextSrl2:
             ' The result is replaced by the check for the transaction nature. Any other CrDr keeps
             ' the True set above.
             Select Case CrDr
-                Case TransactionNatureEnum.trnCash 'CASH
+                Case TransactionNatureEnum.Cash 'CASH
                     IsValidDebits = IsValidDebitsCash()
-                Case TransactionNatureEnum.trnClearing 'CLEARING
+                Case TransactionNatureEnum.Clearing 'CLEARING
                     IsValidDebits = IsValidDebitsClearing()
-                Case TransactionNatureEnum.trnTransfer 'TRANSFER
+                Case TransactionNatureEnum.Transfer 'TRANSFER
                     IsValidDebits = IsValidDebitsTransfer()
             End Select
 

@@ -464,7 +464,7 @@ Exit_IsValidChequeNumber:
             End Select
             ' For a credit entry, the account must be a general-ledger account with liability
             ' nature. Each failure returns False at once.
-            If CrDr = TransactionNatureEnum.gCredit Then
+            If CrDr = TransactionNatureEnum.Credit Then
                 If Accounts.BaseType <> BaseTypeEnum.gGeneralLedger Then
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0127") & "|"
                     IsValidMain = False
@@ -489,7 +489,7 @@ Exit_IsValidChequeNumber:
                 End If
             End If
             'PAN Number is required
-            If CrDr = TransactionNatureEnum.gDebit And VoucherType = VoucherTypesEnum.gVchGenericVoucher And TrnProcessType = TransProcessEnum.gAdd And Accounts.BaseType <> BaseTypeEnum.gGeneralLedger Then
+            If CrDr = TransactionNatureEnum.Debit And VoucherType = VoucherTypesEnum.gVchGenericVoucher And TrnProcessType = TransProcessEnum.gAdd And Accounts.BaseType <> BaseTypeEnum.gGeneralLedger Then
                 If IsPANNoReqd = True Then
                     ' The threshold includes the limit itself. With a limit of 50000, an amount of
                     ' exactly 50000 needs a PAN. When IsPANNoReqd is True, a missing PAN is an

@@ -80,7 +80,7 @@ Partial Public Class dDailytransactions
                         ' Cleared for each row so that a row matching no case does not rerun the
                         ' previous row's update.
                         selquery = ""
-                        If drList("CrDr") = TransactionNatureEnum.Dr Then
+                        If drList("CrDr") = TransactionNatureEnum.Debit Then
                             Select Case drList("VoucherType")
                                 Case VoucherTypesEnum.PPFDeposit
                                     ' The NULL wrapper treats a missing balance as 0, because

@@ -284,9 +284,9 @@ Partial Public Class dDailytransactions
 
             ' Only the inter-branch leg (branchcode differs from transactioncode) is wanted: crdr
             ' 3 for credit natures, 6 for debit natures. Any other nature adds no crdr filter.
-            If pCrDr = TransactionNatureEnum.CrDr_Cr Or pCrDr = TransactionNatureEnum.CrDr_Ct Then
+            If pCrDr = TransactionNatureEnum.Credit Or pCrDr = TransactionNatureEnum.CrDr_Ct Then
                 strSQL = strSQL & " and d.crdr=3"
-            ElseIf pCrDr = TransactionNatureEnum.CrDr_Dr Or pCrDr = TransactionNatureEnum.CrDr_Dt Then
+            ElseIf pCrDr = TransactionNatureEnum.Debit Or pCrDr = TransactionNatureEnum.CrDr_Dt Then
                 strSQL = strSQL & " and d.crdr=6"
             End If
             Return OpenDataTable(strSQL, "TempInterBRDetails")

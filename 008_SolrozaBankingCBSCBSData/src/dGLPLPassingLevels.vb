@@ -62,17 +62,17 @@ Public Class dGLPLPassingLevels
             ' The limit column depends on nature and inter-branch flag. For example, Debit_Cash
             ' across branches reads IBDebitCash.
             Select Case pOption
-                Case EnumClass.TransactionNatureEnum.Credit_Cash
+                Case EnumClass.TransactionNatureEnum.CashCredit
                     If blnIsInterBr Then str = "IBCreditCash" Else str = "CreditCash"
-                Case EnumClass.TransactionNatureEnum.Credit_Clearing
+                Case EnumClass.TransactionNatureEnum.ClearingCredit
                     If blnIsInterBr Then str = "IBCreditClearing" Else str = "CreditClearing"
-                Case EnumClass.TransactionNatureEnum.Credit_Transfer
+                Case EnumClass.TransactionNatureEnum.TransferCredit
                     If blnIsInterBr Then str = "IBCreditTransfer" Else str = "CreditTransfer"
-                Case EnumClass.TransactionNatureEnum.Debit_Cash
+                Case EnumClass.TransactionNatureEnum.CashDebit
                     If blnIsInterBr Then str = "IBDebitCash" Else str = "DebitCash"
-                Case EnumClass.TransactionNatureEnum.Debit_Clearing
+                Case EnumClass.TransactionNatureEnum.ClearingDebit
                     If blnIsInterBr Then str = "IBDebitClearing" Else str = "DebitClearing"
-                Case EnumClass.TransactionNatureEnum.Debit_Transfer
+                Case EnumClass.TransactionNatureEnum.TransferDebit
                     If blnIsInterBr Then str = "IBDebitTransfer" Else str = "DebitTransfer"
             End Select
             ' The join goes through the operator's PassingLevel, so only that level's row for the

@@ -47,11 +47,11 @@ Public Class dTransactionType
 			' Any other TrnType adds no channel filter, so types from every channel are
 			' listed.
 			Select Case TrnType
-				Case TransactionTypeEnum.CashTransaction
+				Case TransactionTypeEnum.CASH
 					strCriteria = " where Cash = 1"
-				Case TransactionTypeEnum.ClearingTransaction
+				Case TransactionTypeEnum.CLEARING
 					strCriteria = " where Clearing = 1"
-				Case TransactionTypeEnum.TransferTransaction
+				Case TransactionTypeEnum.Transfer
 					strCriteria = " where Transfer = 1"
 			End Select
 
