@@ -16,11 +16,6 @@ Public Class EnumClass
         Loans
     End Enum
 
-    Public Enum AcBaseTypeEnum
-        SafeCustody
-        Loans
-    End Enum
-
     Public Enum AccessFromOtherBranchEnum
         No
     End Enum
@@ -1129,16 +1124,6 @@ Public Class EnumClass
         CashCredit
     End Enum
 
-    Public Enum BaseAcType
-        Loan
-        cSavings
-        cCurrent
-    End Enum
-
-    Public Enum BaseAcTypeEnum
-        Loan
-    End Enum
-
     Public Enum BaseBillType
         LocalZonal
         Outstation
@@ -1165,31 +1150,18 @@ Public Class EnumClass
     End Enum
 
     Public Enum BaseTypeEnum
-        enmLoans
-        enmAdvances
         Deposit
         OtherAccount
-        Loans
-        Others
-        Banks
         ClearingBillsBase
         ClearingBillsForward
         OutStationBillsBase
-        Loan
         CashCredit
-        GL_ACCONUT_TYPE
-        PL_ACCOUNT_TYPE
         btReceivableAsset
-        btLoans
-        btDeposits
-        btCashCredit
         Gold
         SundryCreditors
-        GL
         BankAccounts
         Suspense
         Expense
-        Asset
         TermLoanAc
         LineOfCredit
         CCAC
@@ -1198,8 +1170,6 @@ Public Class EnumClass
         SBAC
         SBLN
         CDAC
-        baseLoan
-        baseAdvance
         Borrowers
         CashInTransit
         All_Transaction
@@ -1209,24 +1179,18 @@ Public Class EnumClass
         NostroBase
         MiscellaneousDepositTD
         SBCA
-        btGL
         KhataBook
         DailyDeposit
-        LoanAccount
         FixedDeposit
         Subsidiary
         General
         BankCustomer
         eODAccount
-        eCurrentAccount
-        LoansType
         Term
         InterBankLoan
-        bLoan
         Term_Deposits
         Saving_Bank_Current
         OD_CC_LOAN
-        Safe_Deposit_Loacker
         Assets
         PuklaAccounts
         SchemeAccounts
@@ -1236,18 +1200,13 @@ Public Class EnumClass
         InvestmentAccounts
         DepositLoan
         CustomerAccounts
-        bstDeposit
         bstBadLoans
         bstProfitAndLoss
         bstLockerSecurityAccount
-        bstLoan
         bstCashCredit
         Borrowings
         BranchCash
         LoanAccounts
-        Lockers
-        Loans_and_Advances
-        Deposits
         LoansAndAdvances
         GLPL
         SecuredAdvances
@@ -1261,22 +1220,16 @@ Public Class EnumClass
         cusAccountLoan
         CusAccountMargin
         cusAccountRegular
-        BaseGL
         BaseSB
         BaseCA
         gClientDeposits
-        gLoansAndAdvances
-        gTermDeposits
-        gGeneralLedger
         SavingAccounts
-        CurrentAccounts
         BorrowingAccounts
         All
         BorrowerAccount
         GeneralLedgerAccount
         CurrentAccount
         CurrentLoanAccounting
-        FD
         Advance
         Locker
         Recurring
@@ -1285,16 +1238,12 @@ Public Class EnumClass
         TrustCC
         CorporateHouseCC
         HighNetworthIndCC
-        Saving
-        Current
         DemandLoan
         S_GODOWN
         INVENTORY
         btGlobal
         btOperative
-        btTermDeposit
         btOverDraftLoans
-        btCustomer
         btExternalLoans
         enuLiabilityBase
         Guarantee
@@ -1870,7 +1819,6 @@ Public Class EnumClass
         DebitOpr
         NoOfWithDrawal
         NoOfDr
-        TranAmt
         Folio
         Entries
         Leaves
@@ -1889,12 +1837,7 @@ Public Class EnumClass
         DDPOStmpLeavesIssued
         BasisLeavesWithDraw
         AllWithDrawal
-        DaysBelowMinLmt
-        MthsBelowMinLmt
         FlatCharge
-        BasisLimit
-        BasisLimitUnutil
-        BasisDeposit
         Cashtransaction
         BasisLeavesTransfer
         BasisAmount
@@ -1935,9 +1878,6 @@ Public Class EnumClass
         NoOfFolioEntryTotal
         NoOfFolioEntryCredit
         MonthlyMinBal
-        UnutilizedLimit
-        NoOfCashDeposit
-        NoOfCashWithdrawal
         TransferDebit
         AMTTYPE
         FOLIOENTRIES
@@ -1950,22 +1890,13 @@ Public Class EnumClass
         CASHWITHDRAWAL
         OVERDRAFTLIMIT
         LIMITBALANCE
-        BaseTypeFolioEntryLeaves
         BaseTypeBranchCharges
         BaseTypeLeafRatio
         BaseTypeCashWithDraw
-        BaseTypeAllWithDraw
-        BaseTypeDurBelowAmt
-        BaseTypeMonthBelowAmt
-        AvgBal
-        BaseTypeUnUtilLimit
-        BaseTypeCashDep
         CashWithDrawalForDraftMrkt
         CashDeposit
         CashReceiptEntryByVouchNo
-        BaseTypeChgForInterBranchTrn
         WithdrawalAmount
-        BaseTypeMonthBelowAmtToSingleVch
         LockerCashDeposit
         CashWDTotAmount
     End Enum
@@ -7509,12 +7440,6 @@ Public Class EnumClass
         LoanRebate
     End Enum
 
-    Public Enum eAccountBaseType
-        eInventoryBaseType
-        eDepositBaseType
-        Loan
-    End Enum
-
     Public Enum InterestCalcType
         FD
     End Enum
@@ -7553,16 +7478,6 @@ Public Class EnumClass
 
     Public Enum eGeneralStatus
         Closed
-    End Enum
-
-
-    Public Enum eBaseTypes
-        BT_CURACC
-        BT_DEPOSIT
-        btGlobal
-        btLoan
-        btOperative
-        btTermDeposit
     End Enum
 
     Public Enum ACStatus

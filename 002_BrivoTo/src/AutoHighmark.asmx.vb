@@ -339,7 +339,7 @@ Public Class Service1
                     .VoucherType = Enums.EnumClass.VoucherTypesEnum.Transfer
                     .VoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.POFC
                     AcBaseType = .gBaseType(.AcNo)
-                    If AcBaseType = Enums.EnumClass.BaseTypeEnum.enmLoans Then
+                    If AcBaseType = Enums.EnumClass.BaseTypeEnum.LoanAccounts Then
                         .VoucherType = EnumClass.VoucherTypesEnum.Loan
                     Else
                         .VoucherType = EnumClass.VoucherTypesEnum.Transfer
@@ -366,7 +366,7 @@ Public Class Service1
                         ' Loan vouchers, and advance accounts when the bank nature is BRISAREL,
                         ' take the repayment-split path. That path also writes a bTrnSpl detail
                         ' row for the voucher.
-                        If .VoucherType = EnumClass.VoucherTypesEnum.Loan OrElse (bytBankNature = EnumClass.BankNatureEnum.BRISAREL AndAlso AcBaseType = EnumClass.BaseTypeEnum.enmAdvances) Then
+                        If .VoucherType = EnumClass.VoucherTypesEnum.Loan OrElse (bytBankNature = EnumClass.BankNatureEnum.BRISAREL AndAlso AcBaseType = EnumClass.BaseTypeEnum.Advance) Then
                             WriteLog(i & " - Loan Voucher / BRISAREL Adv Voucher")
                             ' Loads the account so FillLoanInfoCommon can read its AccountType,
                             ' AccountMaster and LoanDetails.
@@ -639,9 +639,9 @@ Skip:
         Dim vdblRecPrinicpal As Decimal
         Try
             vdblRecRevInt = pAmount
-            If pObjAccount.BaseType = EnumClass.BaseTypeEnum.enmLoans Then
+            If pObjAccount.BaseType = EnumClass.BaseTypeEnum.LoanAccounts Then
                 vsPrincipal3 = pObjAccount.LoanDetails.DuePrinciple - pObjAccount.LoanDetails.RecPrinciple
-            ElseIf pObjAccount.BaseType = EnumClass.BaseTypeEnum.enmAdvances Then
+            ElseIf pObjAccount.BaseType = EnumClass.BaseTypeEnum.Advance Then
             End If
             Me.FillLoanRepaymentForBRISAREL(pObjAccount.AcNo, vdblRecRevInt, pObjAccount, vdblInstIntCur, vdblInstPenalty, vdblRecInsurance, vdblRecOth, vdblRecExtraInt, vdblRecRegInt, vdblRecExtraCurInt, vdblRecCurInt, vdblNPAInt, vdblRecPrinicpal, "", pWorkingDate)
             vsPenal3 = vdblRecExtraCurInt
@@ -701,9 +701,9 @@ Skip:
             If GetBankNature() = EnumClass.BankNatureEnum.DortezaCathlolic Then
                 decRecApprisalchg = Val(pObjAccount.AccountMaster.BCIssueCharges & "")
             End If
-            If pObjAccount.BaseType = EnumClass.BaseTypeEnum.enmLoans Then
+            If pObjAccount.BaseType = EnumClass.BaseTypeEnum.LoanAccounts Then
                 vsVoucherAmount = pObjAccount.LoanDetails.DuePrinciple - pObjAccount.LoanDetails.RecPrinciple
-            ElseIf pObjAccount.BaseType = EnumClass.BaseTypeEnum.enmAdvances Then
+            ElseIf pObjAccount.BaseType = EnumClass.BaseTypeEnum.Advance Then
                 vsVoucherAmount = pObjAccount.AccountMaster.ClearBalance
             End If
             decVoucharDetailAmount = decVoucherAmount
@@ -752,7 +752,7 @@ Skip:
             decRecInt = decNotReceivedInt
             ' Current interest is applied only when ApplyIntAtTran = 1 and something remains. For
             ' loans it also needs IntOnEMIBasis 0, or 1 with equal instalments.
-            If pObjAccount.AccountType.BaseType = EnumClass.BaseTypeEnum.enmLoans Then
+            If pObjAccount.AccountType.BaseType = EnumClass.BaseTypeEnum.LoanAccounts Then
                 If (pObjAccount.AccountType.ApplyIntAtTran = 1 And decVoucharDetailAmount > 0 And (pObjAccount.AccountType.IntOnEMIBasis = 0 Or (pObjAccount.AccountType.IntOnEMIBasis = 1 And pObjAccount.LoanDetails.InstallmentType = Enums.EnumClass.InstallmentTypeEnum.EqualInstallment))) Then
                     pObjAccount.ApplyDebitInterestTillDate(pObjAccount.AcNo, pObjAccount.BaseType, pWorkingDate, decDueCurrInt2, decDueExtraCurrInt2, 0, 0, False, 0, 0, 0, False, False)
                     decDueExtraCurrInt = decDueExtraCurrInt2

@@ -174,7 +174,7 @@ Partial Public Class BusinessCommon
                                     End If
                                 ElseIf (getBankNature = BankNatureEnum.CoOperativeBank _
                                         Or getBankNature = BankNatureEnum.Bank) _
-                                          And Me.gBaseType(.AcNo) = BaseTypeEnum.Others Then
+                                          And Me.gBaseType(.AcNo) = BaseTypeEnum.OtherAccount Then
                                     .VoucherType = VoucherTypesEnum.InterBranchAccounting
                                 Else
                                     .VoucherType = VoucherTypesEnum.Transfer

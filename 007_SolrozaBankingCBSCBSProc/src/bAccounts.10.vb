@@ -482,7 +482,7 @@ ErrHandle:
 
         Try
             'Populates the String Property ErrorStr with appropriate Business_Error Message if any error occured.
-            If BaseType = BaseTypeEnum.Loans Or BaseType = BaseTypeEnum.Deposit Or BaseType = BaseTypeEnum.Others Or BaseType = BaseTypeEnum.Banks Then
+            If BaseType = BaseTypeEnum.LoanAccounts Or BaseType = BaseTypeEnum.Deposit Or BaseType = BaseTypeEnum.OtherAccount Or BaseType = BaseTypeEnum.BankAccounts Then
                 IsValidForRatechange = True
             Else
                 IsValidForRatechange = False

@@ -119,7 +119,7 @@ Partial Public Class bAccounts
                 End If
                 InsertIntoRiskCategoryHistory(True)
             ElseIf mvarAuthorised = 1 Then
-                If mvarBaseType = BaseTypeEnum.Loan Or mvarBaseType = 4 Or mvarBaseType = 3 Then
+                If mvarBaseType = BaseTypeEnum.LoanAccounts Or mvarBaseType = 4 Or mvarBaseType = 3 Then
                     If GetBankNature() = 19 OrElse IsRuleEnable(RuleNo.CheckDRBalAtAcOpen) Then
                         If CheckDrProcessingVoucher(iAuthoNode, iSupervisor) = False Then
                             Pass = False
@@ -169,7 +169,7 @@ Partial Public Class bAccounts
                 ' authorisation.
                 strTempAuth = mvarAuthorised
                 mvarAuthorised = 0
-                If mvarBaseType = BaseTypeEnum.Loan Then
+                If mvarBaseType = BaseTypeEnum.LoanAccounts Then
                     If Not LoanDetails.FirstInstDate Is Nothing Then
                         If AccountType.LoanPurpose = LoanPurpose.Home Then
                             If UCase(System.Configuration.ConfigurationManager.AppSettings("BankShortName") & "") = "VALVATIA" Then
@@ -234,7 +234,7 @@ Partial Public Class bAccounts
                     Pass = UpdateInternetBankingDetails(mvarCustomerNumber, mvarOperator, mvarSupervisor, mvarAcNo & "^" & mvarBaseType & "^1^" & mvarNetBankingTransAllow & "|", False, "", "", -1, "", 0, 0, 0, -1, -1, -1, 0)
                 End If
 
-                If (mvarBaseType = BaseTypeEnum.Loan Or mvarBaseType = 4 Or mvarBaseType = 3) Then
+                If (mvarBaseType = BaseTypeEnum.LoanAccounts Or mvarBaseType = 4 Or mvarBaseType = 3) Then
                     bLimitObj = New bLimitAccount
                     If bLimitObj.GetRecord(AcNo, 1) Then
                         bLimitObj.AuthorisationNode = AuthoNode
@@ -245,7 +245,7 @@ Partial Public Class bAccounts
                 ' A default-rate record is inserted only when the branch default is non-zero and
                 ' differs from the account's Rate1. The same objDefIntRate object is refilled for
                 ' each rate type.
-                If (mvarBaseType = BaseTypeEnum.Loan Or mvarBaseType = 4 Or mvarBaseType = 3) Then
+                If (mvarBaseType = BaseTypeEnum.LoanAccounts Or mvarBaseType = 4 Or mvarBaseType = 3) Then
                     Dim objDefIntRate As New bIntRateMasterDefault
                     If InterestRates.GetRecord(Me.AcNo, InterestRateTypeEnum.Debit, CurrDate) = True Then
                         If AccountTypeBranch.DebitInterestRate <> 0 And Not AccountTypeBranch.DebitInterestRate = InterestRates.Rate1 Then

@@ -141,7 +141,7 @@ Partial Public Class bBillsCommon
                 ' Loan accounts always post as loan repayment, or as loan charges for that
                 ' transaction type, whatever pVoucherType says.
                 If .AcNo > 0 Then
-                    If .gBaseType(.AcNo) = EnumClass.BaseTypeEnum.Loan Then
+                    If .gBaseType(.AcNo) = EnumClass.BaseTypeEnum.LoanAccounts Then
                         .VoucherType = EnumClass.VoucherTypesEnum.LoanRepayment
                         If .TrnType = EnumClass.TransactionTypeEnum.LoanCharges Then .VoucherType = EnumClass.VoucherTypesEnum.LoanCharges
                     End If
@@ -452,7 +452,7 @@ ChqDateNotBlank:
             Dim decRecInt, decRecCurrInt, decRecPrinciple As Decimal
             Dim decRecAmount As Decimal = pAmount
 
-            If pObjAccount.BaseType = EnumClass.BaseTypeEnum.Loan Then
+            If pObjAccount.BaseType = EnumClass.BaseTypeEnum.LoanAccounts Then
                 vsPrincipal3 = pObjAccount.LoanDetails.DuePrinciple - pObjAccount.LoanDetails.RecPrinciple
             ElseIf pObjAccount.BaseType = EnumClass.BaseTypeEnum.CashCredit Then
             End If
@@ -515,7 +515,7 @@ ChqDateNotBlank:
                     decDueLoanRebat = Val((.AccountMaster.BCIssueCharges) & "")
                 End If
 
-                If .BaseType = EnumClass.BaseTypeEnum.Loan Then
+                If .BaseType = EnumClass.BaseTypeEnum.LoanAccounts Then
                     decDuePrincipal = .LoanDetails.DuePrinciple - .LoanDetails.RecPrinciple  'principal balance
                 ElseIf .BaseType = EnumClass.BaseTypeEnum.CashCredit Then
                     decDuePrincipal = .AccountMaster.ClearBalance 'principal balance
@@ -572,7 +572,7 @@ ChqDateNotBlank:
                 ' Interest up to pWorkingDate is charged only when the account type applies
                 ' interest at transaction and money is left after the arrears. For loans it also
                 ' requires interest not on EMI basis, or EMI basis with InstallmentType 1.
-                If pObjAccount.AccountType.BaseType = EnumClass.BaseTypeEnum.Loan Then
+                If pObjAccount.AccountType.BaseType = EnumClass.BaseTypeEnum.LoanAccounts Then
                     If pObjAccount.AccountType.ApplyIntAtTran = EnumClass.YesNoEnum.Yes And decVoucherAmount > 0 And
                         (pObjAccount.AccountType.IntOnEMIBasis = 0 Or (pObjAccount.AccountType.IntOnEMIBasis = 1 And pObjAccount.LoanDetails.InstallmentType = 1)) Then
                         pObjAccount.ApplyDebitInterestTillDate(pObjAccount.AcNo, pObjAccount.BaseType, pWorkingDate, decCurrInt, decDueCurrExtraInt, 0, 0, False, 0, 0, 0, False, False)

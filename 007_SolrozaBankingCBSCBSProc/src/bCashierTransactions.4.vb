@@ -266,7 +266,7 @@ Partial Public Class bCashierTransactions
                     With MyDailyTrn
                         Dim intBranchCode As Integer
                         intBranchCode = gBranchCode(mvarAcNo)
-                        If (Me(mvarAcNo) = BaseTypeEnum.GL_ACCONUT_TYPE) Or (Me(mvarAcNo) = BaseTypeEnum.PL_ACCOUNT_TYPE) Then
+                        If (Me(mvarAcNo) = BaseTypeEnum.GeneralLedgerAccount) Or (Me(mvarAcNo) = BaseTypeEnum.bstProfitAndLoss) Then
                             isGLPLInterBranchAc(mvarBranchCode, mvarAcNo, intBranchCode)
                             ' A resolved branch of 0 or 9999 is not used. The entry is looked up
                             ' under the cashier's own branch instead.

@@ -157,7 +157,7 @@ Partial Public Class bChargeCalc
                     ElseIf lrsPatSubPatType.Rows(0)("BaseType") = Enums.EnumClass.ChgCalBaseTypeEnum.NoOfWithDrawal Then   ''for No of WithDrawal
                         lFinalCharge = FChGForCashWithdrawal(pAcNo, pAmtTypeAmt, lrsPatSubPatComp, lForPeriod, lToPeriod, lrsPatSubPatType.Rows(0)("BaseType"), Nothing)
                     ElseIf lrsPatSubPatType.Rows(0)("BaseType") = Enums.EnumClass.ChgCalBaseTypeEnum.NoOfDr Then  '' For No Of Dr
-                    ElseIf lrsPatSubPatType.Rows(0)("BaseType") = Enums.EnumClass.ChgCalBaseTypeEnum.TranAmt Then  '' For TranAmt
+                    ElseIf lrsPatSubPatType.Rows(0)("BaseType") = Enums.EnumClass.ChgCalBaseTypeEnum.TransAmount Then  '' For TranAmt
                         lFinalCharge = FChGForTransAmount(pAcNo, pAmtTypeAmt, lrsPatSubPatComp, lForPeriod, lToPeriod, lrsPatSubPatType.Rows(0)("BaseType"), Nothing)
                     End If
                     ''******************************************************************

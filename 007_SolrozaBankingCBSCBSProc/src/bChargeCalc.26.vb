@@ -199,7 +199,7 @@ Partial Public Class bChargeCalc
                 End If
 
                 ' GL accounts skip the home-branch, day-over, customer-number and NPA checks.
-                If .Item("BaseType") <> BaseTypeEnum.GL Then
+                If .Item("BaseType") <> BaseTypeEnum.GeneralLedgerAccount Then
 
                     ' A null flag is treated the same as 0, meaning access from another branch is
                     ' not allowed.
@@ -275,7 +275,7 @@ Partial Public Class bChargeCalc
 
 
 
-                If .Item("BaseType") <> BaseTypeEnum.GL Then
+                If .Item("BaseType") <> BaseTypeEnum.GeneralLedgerAccount Then
                     If gBranchCode(objDaily.AcNo) <> objDaily.BranchCode Then
 
                         If IBEntryAllowedForUser(objDaily.CurrencyCode, objDaily.BranchCode, Supervisor, pPassingLevel, BranchMaster.BranchGrade, objDaily.AcNo) = False Then
@@ -305,7 +305,7 @@ Partial Public Class bChargeCalc
                     End If
                 End If
                 Select Case .Item("BaseType")
-                    Case BaseTypeEnum.Loans, BaseTypeEnum.eODAccount, BaseTypeEnum.Recurring, BaseTypeEnum.Term_Deposits
+                    Case BaseTypeEnum.LoanAccounts, BaseTypeEnum.eODAccount, BaseTypeEnum.Recurring, BaseTypeEnum.Term_Deposits
                         If BranchMaster.HODesignatedStatus = BranchStatusEnum.Normal_Branch Then
                             ' No message is added here when IsValidForOffLine fails. Only its own
                             ' outcome decides the result.
@@ -318,7 +318,7 @@ Partial Public Class bChargeCalc
 
             ' An inter-branch account pair must exist between the login branch and the account's
             ' branch before a non-GL cross-branch posting can pass.
-            If dtAcDetails.Rows(0).Item("BaseType") <> BaseTypeEnum.GL Then
+            If dtAcDetails.Rows(0).Item("BaseType") <> BaseTypeEnum.GeneralLedgerAccount Then
 
 
                 If gBranchCode(objDaily.AcNo) <> objDaily.BranchCode Then
@@ -381,7 +381,7 @@ Partial Public Class bChargeCalc
 
             ' Only loans, overdrafts and term loans are checked for balance short. Only this
             ' failure sets pRefIsBalShort.
-            If dtAcDetails.Rows(0).Item("BaseType") = BaseTypeEnum.Loans Or dtAcDetails.Rows(0).Item("BaseType") = BaseTypeEnum.eODAccount Or dtAcDetails.Rows(0).Item("BaseType") = BaseTypeEnum.TermLoanAc Then
+            If dtAcDetails.Rows(0).Item("BaseType") = BaseTypeEnum.LoanAccounts Or dtAcDetails.Rows(0).Item("BaseType") = BaseTypeEnum.eODAccount Or dtAcDetails.Rows(0).Item("BaseType") = BaseTypeEnum.TermLoanAc Then
                 'Check for Balance Short
                 If Not objDaily.IsValidForBalanceShort() Then
                     pRefIsBalShort = True

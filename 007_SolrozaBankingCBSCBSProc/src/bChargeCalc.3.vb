@@ -343,7 +343,7 @@ Partial Public Class bChargeCalc
                                 mChgForAcNo = FChGForCashWithdrawal(pAcNo, mBalanceForChgCal, rsPatSubPat, dteFrom, varToDate, rsPatType.Rows(0)("BaseType"), )
                             ElseIf rsPatType.Rows(0)("BaseType") = EnumClass.ChgCalBaseTypeEnum.AllWithDrawal Then
                                 mChgForAcNo = FChGForAllWithdrawal(pAcNo, mBalanceForChgCal, rsPatSubPat, dteFrom, varToDate, rsPatType.Rows(0)("BaseType"), )
-                            ElseIf rsPatType.Rows(0)("BaseType") = EnumClass.ChgCalBaseTypeEnum.DaysBelowMinLmt Then
+                            ElseIf rsPatType.Rows(0)("BaseType") = EnumClass.ChgCalBaseTypeEnum.DaysBelowMinBal Then
                                 ' When the caller turns off base type rules, its own
                                 ' pCalBasisValue is passed instead of the row's BaseType.
                                 If blnFollowBaseTypeRules = False Then
@@ -351,15 +351,15 @@ Partial Public Class bChargeCalc
                                 Else
                                     mChgForAcNo = FChGForDaysBelowMinBal(pAcNo, mBalanceForChgCal, rsPatSubPat, dteFrom, varToDate, rsPatType.Rows(0)("BaseType"), )
                                 End If
-                            ElseIf rsPatType.Rows(0)("BaseType") = EnumClass.ChgCalBaseTypeEnum.MthsBelowMinLmt Then
+                            ElseIf rsPatType.Rows(0)("BaseType") = EnumClass.ChgCalBaseTypeEnum.MonthsBelowMinBal Then
                                 mChgForAcNo = FChGForMthsBelowMinBal(pAcNo, mBalanceForChgCal, rsPatSubPat, dteFrom, varToDate, rsPatType.Rows(0)("BaseType"), , pIsForChgCal, PerMonthCharges)
                             ElseIf rsPatType.Rows(0)("BaseType") = EnumClass.ChgCalBaseTypeEnum.FlatCharge Then
                                 mChgForAcNo = FChGForAverageBalance(pAcNo, mBalanceForChgCal, rsPatSubPat, dteFrom, varToDate, rsPatType.Rows(0)("BaseType"), , pIsForChgCal)
-                            ElseIf rsPatType.Rows(0)("BaseType") = EnumClass.ChgCalBaseTypeEnum.BasisLimit Then           'Limit
+                            ElseIf rsPatType.Rows(0)("BaseType") = EnumClass.ChgCalBaseTypeEnum.Limit Then           'Limit
                                 mChgForAcNo = FChGForLimit(pAcNo, pBranchCode, mBalanceForChgCal, rsPatSubPat, dteFrom, varToDate, rsPatType.Rows(0)("BaseType"), , ForLimitExpire) 'Basis
-                            ElseIf rsPatType.Rows(0)("BaseType") = EnumClass.ChgCalBaseTypeEnum.BasisLimitUnutil Then       'UnUtil Limit
+                            ElseIf rsPatType.Rows(0)("BaseType") = EnumClass.ChgCalBaseTypeEnum.UnUtilisedLimit Then       'UnUtil Limit
                                 mChgForAcNo = FChGForUnUtilLimit(pAcNo, pBranchCode, mBalanceForChgCal, rsPatSubPat, dteFrom, varToDate, rsPatType.Rows(0)("BaseType"), ) 'UnUtil
-                            ElseIf rsPatType.Rows(0)("BaseType") = EnumClass.ChgCalBaseTypeEnum.BasisDeposit Then   'Basis is CashDeposit
+                            ElseIf rsPatType.Rows(0)("BaseType") = EnumClass.ChgCalBaseTypeEnum.CashDeposits Then   'Basis is CashDeposit
                                 mChgForAcNo = FChGForCashDeposit(pAcNo, mBalanceForChgCal, rsPatSubPat, dteFrom, varToDate, rsPatType.Rows(0)("BaseType"), )
                             ElseIf rsPatType.Rows(0)("BaseType") = EnumClass.ChgCalBaseTypeEnum.Cashtransaction Then
                                 ' Only pattern 9050 passes its pattern number on to the cash
@@ -515,17 +515,17 @@ Partial Public Class bChargeCalc
                             mChgForAcNo = FChGForCashWithdrawal(pAcNo, mBalanceForChgCal, rsPatSubPat, dteFrom, varToDate, rsPatType.Rows(0)("BaseType"), )
                         ElseIf rsPatType.Rows(0)("BaseType") = EnumClass.ChgCalBaseTypeEnum.AllWithDrawal Then
                             mChgForAcNo = FChGForAllWithdrawal(pAcNo, mBalanceForChgCal, rsPatSubPat, dteFrom, varToDate, rsPatType.Rows(0)("BaseType"), )
-                        ElseIf rsPatType.Rows(0)("BaseType") = EnumClass.ChgCalBaseTypeEnum.DaysBelowMinLmt Then
+                        ElseIf rsPatType.Rows(0)("BaseType") = EnumClass.ChgCalBaseTypeEnum.DaysBelowMinBal Then
                             mChgForAcNo = FChGForDaysBelowMinBal(pAcNo, mBalanceForChgCal, rsPatSubPat, dteFrom, varToDate, rsPatType.Rows(0)("BaseType"), )
-                        ElseIf rsPatType.Rows(0)("BaseType") = EnumClass.ChgCalBaseTypeEnum.MthsBelowMinLmt Then
+                        ElseIf rsPatType.Rows(0)("BaseType") = EnumClass.ChgCalBaseTypeEnum.MonthsBelowMinBal Then
                             mChgForAcNo = FChGForMthsBelowMinBal(pAcNo, mBalanceForChgCal, rsPatSubPat, dteFrom, varToDate, rsPatType.Rows(0)("BaseType"), , pIsForChgCal, PerMonthCharges)
                         ElseIf rsPatType.Rows(0)("BaseType") = EnumClass.ChgCalBaseTypeEnum.FlatCharge Then
                             mChgForAcNo = FChGForAverageBalance(pAcNo, mBalanceForChgCal, rsPatSubPat, dteFrom, varToDate, rsPatType.Rows(0)("BaseType"), , pIsForChgCal)
-                        ElseIf rsPatType.Rows(0)("BaseType") = EnumClass.ChgCalBaseTypeEnum.BasisLimit Then           'Limit
+                        ElseIf rsPatType.Rows(0)("BaseType") = EnumClass.ChgCalBaseTypeEnum.Limit Then           'Limit
                             mChgForAcNo = FChGForLimit(pAcNo, pBranchCode, mBalanceForChgCal, rsPatSubPat, dteFrom, varToDate, rsPatType.Rows(0)("BaseType"), , ForLimitExpire) 'Basis
-                        ElseIf rsPatType.Rows(0)("BaseType") = EnumClass.ChgCalBaseTypeEnum.BasisLimitUnutil Then       'UnUtil Limit
+                        ElseIf rsPatType.Rows(0)("BaseType") = EnumClass.ChgCalBaseTypeEnum.UnUtilisedLimit Then       'UnUtil Limit
                             mChgForAcNo = FChGForUnUtilLimit(pAcNo, pBranchCode, mBalanceForChgCal, rsPatSubPat, dteFrom, varToDate, rsPatType.Rows(0)("BaseType"), ) 'UnUtil
-                        ElseIf rsPatType.Rows(0)("BaseType") = EnumClass.ChgCalBaseTypeEnum.BasisDeposit Then   'Basis is CashDeposit
+                        ElseIf rsPatType.Rows(0)("BaseType") = EnumClass.ChgCalBaseTypeEnum.CashDeposits Then   'Basis is CashDeposit
                             mChgForAcNo = FChGForCashDeposit(pAcNo, mBalanceForChgCal, rsPatSubPat, dteFrom, varToDate, rsPatType.Rows(0)("BaseType"), )
                         ElseIf rsPatType.Rows(0)("BaseType") = EnumClass.ChgCalBaseTypeEnum.Cashtransaction Then
                             mChgForAcNo = FChGForCashWithdrawal(pAcNo, mBalanceForChgCal, rsPatSubPat, dteFrom, varToDate, rsPatType.Rows(0)("BaseType"), )

@@ -117,7 +117,7 @@ GotoUpdateDaily:
                     ' checked for a balance shortfall, so pRefIsBalShort lets the caller tell a
                     ' short balance apart from other failures.
                     If .Accounts.GetRecord(pnAcno, Nothing, 0, 0, True, True) Then
-                        If .Accounts.BaseType = BaseTypeEnum.btLoans Or .Accounts.BaseType = BaseTypeEnum.btDeposits Or .Accounts.BaseType = BaseTypeEnum.btCashCredit Then
+                        If .Accounts.BaseType = BaseTypeEnum.LoanAccounts Or .Accounts.BaseType = BaseTypeEnum.Deposit Or .Accounts.BaseType = BaseTypeEnum.CashCredit Then
                             If Not .IsValidForBalanceShort() Then pRefIsBalShort = True
                         End If
                     End If

@@ -337,11 +337,11 @@ Partial Public Class bChargeCalcARS
                     CalcFlatCharge = FChGForAverageBalance(pAcNo, pApplAmtType, rsABMTS, prevFromDate, prevToDate, rsE.Rows(0).Item("BaseType"), Nothing, False)
                 ElseIf rsE.Rows(0).Item("BaseType") = Enums.EnumClass.ChgCalBaseTypeEnum.Limit Then
                     CalcFlatCharge = FChGForLimit(pAcNo, pBranchCode, pAmtTypeAmt, rsABMTS, prevFromDate, prevToDate, rsE.Rows(0).Item("BaseType"), pBTCalcBasis, False)
-                ElseIf rsE.Rows(0).Item("BaseType") = Enums.EnumClass.ChgCalBaseTypeEnum.UnutilizedLimit Then
+                ElseIf rsE.Rows(0).Item("BaseType") = Enums.EnumClass.ChgCalBaseTypeEnum.UnUtilisedLimit Then
                     CalcFlatCharge = FChGForUnUtilLimit(pAcNo, pBranchCode, pAmtTypeAmt, rsABMTS, prevFromDate, prevToDate, rsE.Rows(0).Item("BaseType"), pBTCalcBasis)
-                ElseIf rsE.Rows(0).Item("BaseType") = Enums.EnumClass.ChgCalBaseTypeEnum.NoOfCashDeposit Then
+                ElseIf rsE.Rows(0).Item("BaseType") = Enums.EnumClass.ChgCalBaseTypeEnum.CashDeposits Then
                     CalcFlatCharge = FChGForCashDeposit(pAcNo, pAmtTypeAmt, rsABMTS, prevFromDate, prevToDate, rsE.Rows(0).Item("BaseType"), pBTCalcBasis)
-                ElseIf rsE.Rows(0).Item("BaseType") = Enums.EnumClass.ChgCalBaseTypeEnum.NoOfCashWithdrawal Then
+                ElseIf rsE.Rows(0).Item("BaseType") = Enums.EnumClass.ChgCalBaseTypeEnum.CashWithdrawals Then
                     CalcFlatCharge = FChGForCashWithdrawal(pAcNo, pAmtTypeAmt, rsABMTS, prevFromDate, prevToDate, rsE.Rows(0).Item("BaseType"), pBTCalcBasis)
                 ElseIf rsE.Rows(0).Item("BaseType") = Enums.EnumClass.ChgCalBaseTypeEnum.TransferDebit Then
                 ElseIf rsE.Rows(0).Item("BaseType") = Enums.EnumClass.ChgCalBaseTypeEnum.TransAmount Then

@@ -191,7 +191,7 @@ Partial Public Class bChargeCalcARS
 
                     ' The call-back block applies only to loan and sundry-creditor accounts,
                     ' and only for debit-side natures.
-                    If (.Item("BaseType") = BaseTypeEnum.Loans Or .Item("BaseType") = BaseTypeEnum.SundryCreditors) Then
+                    If (.Item("BaseType") = BaseTypeEnum.LoanAccounts Or .Item("BaseType") = BaseTypeEnum.SundryCreditors) Then
                         If objDaily.CrDr >= TransactionNatureEnum.PVPCredit Then
                             If .IsNull("CallBackStatus") = False Then
                                 If .Item("CallBackStatus") = 1 Then
@@ -217,7 +217,7 @@ Partial Public Class bChargeCalcARS
                     ' GL accounts skip the own-branch, process, customer and
                     ' operating-authority checks. A null flag here is treated the same as
                     ' zero.
-                    If .Item("BaseType") <> BaseTypeEnum.GL Then
+                    If .Item("BaseType") <> BaseTypeEnum.GeneralLedgerAccount Then
                         If .IsNull("AllowAccessFromOtherBranch") OrElse .Item("AllowAccessFromOtherBranch") = 0 Then
                             If gBranchCode(objDaily.AcNo) <> objDaily.BranchCode Then
                                 objDaily.ErrorStr = objDaily.ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0026") & "|"
@@ -294,7 +294,7 @@ Partial Public Class bChargeCalcARS
                         End If
                     End If
 
-                    If .Item("BaseType") <> BaseTypeEnum.GL Then
+                    If .Item("BaseType") <> BaseTypeEnum.GeneralLedgerAccount Then
                         If gBranchCode(objDaily.AcNo) <> objDaily.BranchCode Then
                             ' Here the class's Supervisor property is passed as the operator.
                             ' The GL path below passes objDaily.OperatorID instead.
@@ -331,7 +331,7 @@ Partial Public Class bChargeCalcARS
                     Select Case lDt.Rows(0).Item("BaseType")
                         Case BaseTypeEnum.BankAccounts, _
                              BaseTypeEnum.Suspense, _
-                             BaseTypeEnum.Loans, _
+                             BaseTypeEnum.LoanAccounts, _
                              BaseTypeEnum.SundryCreditors
 
                             mblnSkipBranchStatusCheck = False
@@ -357,7 +357,7 @@ Partial Public Class bChargeCalcARS
             End If
 
             ' Row 0 is safe to read here, since an empty result already returned above.
-            If lDt.Rows(0).Item("BaseType") <> BaseTypeEnum.GL Then
+            If lDt.Rows(0).Item("BaseType") <> BaseTypeEnum.GeneralLedgerAccount Then
                 If gBranchCode(objDaily.AcNo) <> objDaily.BranchCode Then
                     ' On failure this helper appends its message to the class's ErrorStr, not
                     ' to objDaily.ErrorStr. Callers must read both to see every reason.
@@ -395,7 +395,7 @@ Partial Public Class bChargeCalcARS
                 Case TransactionNatureEnum.PVPCredit, TransactionNatureEnum.InclinationDebit, TransactionNatureEnum.OtherDebit
                     ''Restricting the account to debited after instalement expired
 
-                    If lDt.Rows(0).Item("BaseType") = BaseTypeEnum.Loans AndAlso _
+                    If lDt.Rows(0).Item("BaseType") = BaseTypeEnum.LoanAccounts AndAlso _
                         (lDt.Rows(0).IsNull("DrAllowedAfterInsExpired") OrElse _
                         lDt.Rows(0).Item("DrAllowedAfterInsExpired") = 0) Then
                         Dim mLimitDetails As String

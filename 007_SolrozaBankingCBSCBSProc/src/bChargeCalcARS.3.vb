@@ -349,7 +349,7 @@ fExitHere:
                                     pMinBal = GetNoOfOperationinPeriod(pAcNo, vnStartDateMinBal, vnEndDateMinBal)
                                 End If
 
-                                If rsSubPat.Rows(0).Item("BaseType") = EnumClass.ChgCalBaseTypeEnum.BaseTypeFolioEntryLeaves Then
+                                If rsSubPat.Rows(0).Item("BaseType") = EnumClass.ChgCalBaseTypeEnum.FolioEntryLeaves Then
                                     pClosureCharge = FChGForFolioEntryLeaves(pAcNo, pMinBal, rsSubSlabs, _
                                    vnStartDateMinBal, vnEndDateMinBal, rsSubPat.Rows(0).Item("BaseType"), Nothing, _
                                     CType(pChargeNo, Short), pIsForChgCal, FolioPerEntry)
@@ -375,10 +375,10 @@ fExitHere:
                                 ElseIf rsSubPat.Rows(0).Item("BaseType") = EnumClass.ChgCalBaseTypeEnum.BaseTypeCashWithDraw Then
                                     pClosureCharge = FChGForCashWithdrawal(pAcNo, pMinBal, rsSubSlabs, _
                                           vnStartDateMinBal, vnEndDateMinBal, rsSubPat.Rows(0).Item("BaseType"), Nothing)
-                                ElseIf rsSubPat.Rows(0).Item("BaseType") = EnumClass.ChgCalBaseTypeEnum.BaseTypeAllWithDraw Then
+                                ElseIf rsSubPat.Rows(0).Item("BaseType") = EnumClass.ChgCalBaseTypeEnum.AllWithDrawal Then
                                     pClosureCharge = FChGForAllWithdrawal(pAcNo, pMinBal, rsSubSlabs, _
                                           vnStartDateMinBal, vnEndDateMinBal, rsSubPat.Rows(0).Item("BaseType"), Nothing)
-                                ElseIf rsSubPat.Rows(0).Item("BaseType") = EnumClass.ChgCalBaseTypeEnum.BaseTypeDurBelowAmt Then
+                                ElseIf rsSubPat.Rows(0).Item("BaseType") = EnumClass.ChgCalBaseTypeEnum.DaysBelowMinBal Then
                                     ' When base-type rules are not followed, pCalBasisValue is
                                     ' passed, converted to Short, in place of the row's BaseType.
                                     If blnFollowBaseTypeRules = False Then
@@ -389,20 +389,20 @@ fExitHere:
                                            vnStartDateMinBal, vnEndDateMinBal, rsSubPat.Rows(0).Item("BaseType"), Nothing)
                                     End If
 
-                                ElseIf rsSubPat.Rows(0).Item("BaseType") = EnumClass.ChgCalBaseTypeEnum.BaseTypeMonthBelowAmt Then
+                                ElseIf rsSubPat.Rows(0).Item("BaseType") = EnumClass.ChgCalBaseTypeEnum.MonthsBelowMinBal Then
                                     pClosureCharge = FChGForMthsBelowMinBal(pAcNo, pMinBal, rsSubSlabs, _
                                         vnStartDateMinBal, vnEndDateMinBal, rsSubPat.Rows(0).Item("BaseType"), Nothing, pIsForChgCal, PerMonthCharges, mwithBalLimit, mMonthminBal, mClearBal)
 
-                                ElseIf rsSubPat.Rows(0).Item("BaseType") = EnumClass.ChgCalBaseTypeEnum.AvgBal Then
+                                ElseIf rsSubPat.Rows(0).Item("BaseType") = EnumClass.ChgCalBaseTypeEnum.AverageBalance Then
                                     pClosureCharge = FChGForAverageBalance(pAcNo, pMinBal, rsSubSlabs, _
                                     vnStartDateMinBal, vnEndDateMinBal, rsSubPat.Rows(0).Item("BaseType"), Nothing, pIsForChgCal)
                                 ElseIf rsSubPat.Rows(0).Item("BaseType") = EnumClass.ChgCalBaseTypeEnum.Limit Then
                                     pClosureCharge = FChGForLimit(pAcNo, pBranchCode, pMinBal, rsSubSlabs, _
                                            vnStartDateMinBal, vnEndDateMinBal, rsSubPat.Rows(0).Item("BaseType"), Nothing, ForLimitExpire)
-                                ElseIf rsSubPat.Rows(0).Item("BaseType") = EnumClass.ChgCalBaseTypeEnum.BaseTypeUnUtilLimit Then
+                                ElseIf rsSubPat.Rows(0).Item("BaseType") = EnumClass.ChgCalBaseTypeEnum.UnUtilisedLimit Then
                                     pClosureCharge = FChGForUnUtilLimit(pAcNo, pBranchCode, pMinBal, rsSubSlabs, _
                                        vnStartDateMinBal, vnEndDateMinBal, rsSubPat.Rows(0).Item("BaseType"), Nothing)
-                                ElseIf rsSubPat.Rows(0).Item("BaseType") = EnumClass.ChgCalBaseTypeEnum.BaseTypeCashDep Then
+                                ElseIf rsSubPat.Rows(0).Item("BaseType") = EnumClass.ChgCalBaseTypeEnum.CashDeposits Then
                                     pClosureCharge = FChGForCashDeposit(pAcNo, pMinBal, rsSubSlabs, _
                                         vnStartDateMinBal, vnEndDateMinBal, rsSubPat.Rows(0).Item("BaseType"), Nothing)
                                 ElseIf rsSubPat.Rows(0).Item("BaseType") = EnumClass.ChgCalBaseTypeEnum.CashWithDrawalForDraftMrkt Then
@@ -426,7 +426,7 @@ fExitHere:
                                     pClosureCharge = FChGForCashDepositForAmount(pAcNo, pMinBal, rsSubSlabs, _
                                        vnStartDateMinBal, vnEndDateMinBal, rsSubPat.Rows(0).Item("BaseType"), Nothing)
 
-                                ElseIf rsSubPat.Rows(0).Item("BaseType") = EnumClass.ChgCalBaseTypeEnum.BaseTypeChgForInterBranchTrn Then
+                                ElseIf rsSubPat.Rows(0).Item("BaseType") = EnumClass.ChgCalBaseTypeEnum.InterBranchTrnChg Then
                                     pClosureCharge = FChGForInterBranchTrnChg(pAcNo, pMinBal, rsSubSlabs, _
                                          vnStartDateMinBal, vnEndDateMinBal, rsSubPat.Rows(0).Item("BaseType"), Nothing, pIsForChgCal)
 
@@ -434,7 +434,7 @@ fExitHere:
                                     pClosureCharge = FChGForAllWithdrawEntry(pAcNo, pMinBal, rsSubSlabs,
                         vnStartDateMinBal, vnEndDateMinBal, rsSubPat.Rows(0).Item("BaseType"), Nothing, CInt(pIsForChgCal), 0, 0, nMaxFolio)
 
-                                ElseIf rsSubPat.Rows(0).Item("Basetype") = EnumClass.ChgCalBaseTypeEnum.BaseTypeMonthBelowAmtToSingleVch Then
+                                ElseIf rsSubPat.Rows(0).Item("Basetype") = EnumClass.ChgCalBaseTypeEnum.MthsBelowMinLmtSingVch Then
                                     ' This reads the opening date unless it was already read
                                     ' above. If the account opened after the charge start date,
                                     ' the window start moves to the first of the month of opening.
@@ -560,7 +560,7 @@ fExitHere:
                             End If
 
 
-                            If rsSubPat.Rows(0).Item("BaseType") = EnumClass.ChgCalBaseTypeEnum.BaseTypeFolioEntryLeaves Then
+                            If rsSubPat.Rows(0).Item("BaseType") = EnumClass.ChgCalBaseTypeEnum.FolioEntryLeaves Then
 
                                 pClosureCharge = FChGForFolioEntryLeaves(pAcNo, pMinBal, rsSubSlabs, _
                                vnStartDateMinBal, vnEndDateMinBal, rsSubPat.Rows(0).Item("BaseType"), Nothing, _
@@ -587,21 +587,21 @@ fExitHere:
                                 pClosureCharge = FChGForCashWithdrawal(pAcNo, pMinBal, rsSubSlabs, _
                                       vnStartDateMinBal, vnEndDateMinBal, rsSubPat.Rows(0).Item("BaseType"), Nothing)
 
-                            ElseIf rsSubPat.Rows(0).Item("BaseType") = EnumClass.ChgCalBaseTypeEnum.BaseTypeAllWithDraw Then
+                            ElseIf rsSubPat.Rows(0).Item("BaseType") = EnumClass.ChgCalBaseTypeEnum.AllWithDrawal Then
 
                                 pClosureCharge = FChGForAllWithdrawal(pAcNo, pMinBal, rsSubSlabs, _
                                       vnStartDateMinBal, vnEndDateMinBal, rsSubPat.Rows(0).Item("BaseType"), Nothing)
 
-                            ElseIf rsSubPat.Rows(0).Item("BaseType") = EnumClass.ChgCalBaseTypeEnum.BaseTypeDurBelowAmt Then
+                            ElseIf rsSubPat.Rows(0).Item("BaseType") = EnumClass.ChgCalBaseTypeEnum.DaysBelowMinBal Then
                                 pClosureCharge = FChGForDaysBelowMinBal(pAcNo, pMinBal, rsSubSlabs, _
                                         vnStartDateMinBal, vnEndDateMinBal, rsSubPat.Rows(0).Item("BaseType"), Nothing)
 
 
-                            ElseIf rsSubPat.Rows(0).Item("BaseType") = EnumClass.ChgCalBaseTypeEnum.BaseTypeMonthBelowAmt Then
+                            ElseIf rsSubPat.Rows(0).Item("BaseType") = EnumClass.ChgCalBaseTypeEnum.MonthsBelowMinBal Then
                                 pClosureCharge = FChGForMthsBelowMinBal(pAcNo, pMinBal, rsSubSlabs, _
                                         vnStartDateMinBal, vnEndDateMinBal, rsSubPat.Rows(0).Item("BaseType"), Nothing, pIsForChgCal, PerMonthCharges, mwithBalLimit, mMonthminBal, mClearBal)
 
-                            ElseIf rsSubPat.Rows(0).Item("BaseType") = EnumClass.ChgCalBaseTypeEnum.AvgBal Then
+                            ElseIf rsSubPat.Rows(0).Item("BaseType") = EnumClass.ChgCalBaseTypeEnum.AverageBalance Then
 
                                 pClosureCharge = FChGForAverageBalance(pAcNo, pMinBal, rsSubSlabs, _
                                 vnStartDateMinBal, vnEndDateMinBal, rsSubPat.Rows(0).Item("BaseType"), Nothing, pIsForChgCal)
@@ -609,10 +609,10 @@ fExitHere:
                                 pClosureCharge = FChGForLimit(pAcNo, pBranchCode, pMinBal, rsSubSlabs, _
                                               vnStartDateMinBal, vnEndDateMinBal, rsSubPat.Rows(0).Item("BaseType"), Nothing, ForLimitExpire)
 
-                            ElseIf rsSubPat.Rows(0).Item("BaseType") = EnumClass.ChgCalBaseTypeEnum.BaseTypeUnUtilLimit Then
+                            ElseIf rsSubPat.Rows(0).Item("BaseType") = EnumClass.ChgCalBaseTypeEnum.UnUtilisedLimit Then
                                 pClosureCharge = FChGForUnUtilLimit(pAcNo, pBranchCode, pMinBal, rsSubSlabs, _
                                               vnStartDateMinBal, vnEndDateMinBal, rsSubPat.Rows(0).Item("BaseType"), Nothing)
-                            ElseIf rsSubPat.Rows(0).Item("BaseType") = EnumClass.ChgCalBaseTypeEnum.BaseTypeCashDep Then
+                            ElseIf rsSubPat.Rows(0).Item("BaseType") = EnumClass.ChgCalBaseTypeEnum.CashDeposits Then
 
                                 pClosureCharge = FChGForCashDeposit(pAcNo, pMinBal, rsSubSlabs, _
                                     vnStartDateMinBal, vnEndDateMinBal, rsSubPat.Rows(0).Item("BaseType"), Nothing)

@@ -127,7 +127,7 @@ Partial Public Class bClearingTransactions
 
                 ' The branch check is skipped for GL accounts and when no branch code is set
                 ' (0).
-                If .BaseType <> BaseTypeEnum.GL_ACCONUT_TYPE And mvarBranchCode > 0 Then
+                If .BaseType <> BaseTypeEnum.GeneralLedgerAccount And mvarBranchCode > 0 Then
                     If gBranchCode(dblAcNo) <> mvarBranchCode And .AllowAccessFromOtherBranch = 0 Then
                         IsValidAccount = False
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0336") & "|" 'Account does not belong to this branch!
@@ -183,9 +183,9 @@ Partial Public Class bClearingTransactions
                 If MyTrnOption = EnumClass.BookingClgTrnOption.BookingClearing1 OrElse MyTrnOption = EnumClass.BookingClgTrnOption.bookingClearing2 OrElse MyTrnOption = EnumClass.BookingClgTrnOption.MulipleCreditAcBookingClearing Then
                     ' Loans are posted as LoanAdjustment and the other accepted base types as
                     ' TransferDebit.
-                    If .BaseType = BaseTypeEnum.CurrentAccount Or .BaseType = BaseTypeEnum.DepositLoan Or .BaseType = BaseTypeEnum.SchemeAccounts Or .BaseType = BaseTypeEnum.Loans Or .BaseType = BaseTypeEnum.GL_ACCONUT_TYPE Then
+                    If .BaseType = BaseTypeEnum.CurrentAccount Or .BaseType = BaseTypeEnum.DepositLoan Or .BaseType = BaseTypeEnum.SchemeAccounts Or .BaseType = BaseTypeEnum.LoanAccounts Or .BaseType = BaseTypeEnum.GeneralLedgerAccount Then
                         mvarVoucherType = EnumClass.VoucherTypesEnum.TransferDebit
-                        If .BaseType = BaseTypeEnum.Loans Then mvarVoucherType = EnumClass.VoucherTypesEnum.LoanAdjustment
+                        If .BaseType = BaseTypeEnum.LoanAccounts Then mvarVoucherType = EnumClass.VoucherTypesEnum.LoanAdjustment
                     Else
                         IsValidAccount = False
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0337") & "|" 'Invalid account base type!
@@ -193,7 +193,7 @@ Partial Public Class bClearingTransactions
                 End If
 
                 If MyTrnOption = EnumClass.BookingClgTrnOption.bookingClgCurrenyPaymentOrder Then
-                    If Not .BaseType = BaseTypeEnum.GL_ACCONUT_TYPE Then
+                    If Not .BaseType = BaseTypeEnum.GeneralLedgerAccount Then
                         IsValidAccount = False
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0338") & "|" 'Invalid account base type!
                     Else
@@ -215,7 +215,7 @@ Partial Public Class bClearingTransactions
 
                 ' When Service Cash Note clearing
                 If MyTrnOption = EnumClass.BookingClgTrnOption.ServiceCashNote Then
-                    If Not (.BaseType = BaseTypeEnum.GL_ACCONUT_TYPE) And Not (.BaseType = 3) Then
+                    If Not (.BaseType = BaseTypeEnum.GeneralLedgerAccount) And Not (.BaseType = 3) Then
                         IsValidAccount = False
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0339") & "|" 'Invalid account type, Service Cash Note allow in only Cash or Loan Deposit(COD) account
                     Else
@@ -328,8 +328,8 @@ Partial Public Class bClearingTransactions
                 ' account ends as TransferDebit, not LoanAdjustment, and a GL base type
                 ' account must also have AcType GeneralLedger.
                 If MyTrnOption = EnumClass.BookingClgTrnOption.BookingClearing2 Then
-                    If .BaseType = BaseTypeEnum.CurrentAccount Or .BaseType = BaseTypeEnum.DepositLoan Or .BaseType = BaseTypeEnum.SchemeAccounts Or .BaseType = BaseTypeEnum.Loans Or _
-                       (.BaseType = BaseTypeEnum.GL_ACCONUT_TYPE And .AcType = AccountTypeEnum.GL) Then
+                    If .BaseType = BaseTypeEnum.CurrentAccount Or .BaseType = BaseTypeEnum.DepositLoan Or .BaseType = BaseTypeEnum.SchemeAccounts Or .BaseType = BaseTypeEnum.LoanAccounts Or _
+                       (.BaseType = BaseTypeEnum.GeneralLedgerAccount And .AcType = AccountTypeEnum.GL) Then
                         mvarVoucherType = EnumClass.VoucherTypesEnum.TransferDebit
                     Else
                         IsValidAccount = False

@@ -142,7 +142,7 @@ Partial Public Class bClearingTransactions
                 strEventMsg = String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0357"), lngClgAcc) & "|"
                 RaiseEvent PostCreditEvent(strEventMsg)
                 Exit Function
-            ElseIf objAcc.BaseType <> BaseTypeEnum.Asset Then
+            ElseIf objAcc.BaseType <> BaseTypeEnum.Assets Then
                 strEventMsg = String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0358"), lngClgAcc) & "|"
                 RaiseEvent PostCreditEvent(strEventMsg)
                 Exit Function

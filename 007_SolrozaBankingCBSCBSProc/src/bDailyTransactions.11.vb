@@ -228,7 +228,7 @@ EndIsValidForOthPay:
                ' Only loan and advance accounts are examined. Other account types return False
                ' with no message.
                Select Case gBaseType(pAcno)
-                   Case BaseTypeEnum.baseLoan, BaseTypeEnum.baseAdvance
+                   Case BaseTypeEnum.LoanAccounts, BaseTypeEnum.Advance
                        ObjAcs = New bAccounts
                        With ObjAcs
                            If .GetRecord(pAcno, Nothing) Then

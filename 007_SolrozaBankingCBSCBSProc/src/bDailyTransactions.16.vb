@@ -229,8 +229,8 @@ Partial Public Class bDailyTransactions
 			' stamps the charge date. It is skipped for Others and Deposits base types.
 			If mvarVoucherType = VoucherTypesEnum.Credit Then
 				If mvarVoucherTakenFrom = 1039 Then
-					If myAccount.BaseType <> BaseTypeEnum.Others Then
-						If myAccount.BaseType <> BaseTypeEnum.Deposits Then
+					If myAccount.BaseType <> BaseTypeEnum.OtherAccount Then
+						If myAccount.BaseType <> BaseTypeEnum.Deposit Then
 							myAccount.AccountMaster.Charges = myAccount.AccountMaster.Charges + mvarAmount
 							myAccount.AccountMaster.LastChgApplDate = mvarTrnDate
 						End If
@@ -300,7 +300,7 @@ Partial Public Class bDailyTransactions
 				End If
 
 				Select Case .BaseType
-				Case BaseTypeEnum.Deposits
+				Case BaseTypeEnum.Deposit
 
 					Select Case VoucherType
 						Case VoucherTypesEnum.FixedDepositDuringDay, VoucherTypesEnum.FixedDepositRecurring
@@ -346,9 +346,9 @@ Partial Public Class bDailyTransactions
 
 			With myAccount
 				Select Case .BaseType
-					Case BaseTypeEnum.Saving, BaseTypeEnum.Current _
+					Case BaseTypeEnum.SavingAccounts, BaseTypeEnum.CurrentAccount _
 						, BaseTypeEnum.Cash, BaseTypeEnum.CashCredit
-					Case BaseTypeEnum.Deposits
+					Case BaseTypeEnum.Deposit
 						Select Case VoucherType
 							Case VoucherTypesEnum.FixedDepositDuringDay, VoucherTypesEnum.FixedDepositRecurring
 								If VoucherTakenFrom <> ModuleTypesEnum.MODULE_GL Then 'Transfer from SB
@@ -391,9 +391,9 @@ Partial Public Class bDailyTransactions
 				Status = True
 				With myAccount
 					Select Case .BaseType
-						Case BaseTypeEnum.Saving, BaseTypeEnum.Current _
+						Case BaseTypeEnum.SavingAccounts, BaseTypeEnum.CurrentAccount _
 							, BaseTypeEnum.Cash, BaseTypeEnum.CashCredit
-						Case BaseTypeEnum.Deposits
+						Case BaseTypeEnum.Deposit
 							If (mvarOffLineInd <> OffLineIndEnum.DuringDayOffLine) And (PostOffLine = False) Then
 								Select Case CrDr
 									Case TransactionNatureEnum.Cheque, TransactionNatureEnum.Cash, _
@@ -490,9 +490,9 @@ Partial Public Class bDailyTransactions
 
 			With myAccount
 				Select Case .BaseType
-					Case BaseTypeEnum.Saving, BaseTypeEnum.Current _
+					Case BaseTypeEnum.SavingAccounts, BaseTypeEnum.CurrentAccount _
 						, BaseTypeEnum.Cash, BaseTypeEnum.CashCredit
-					Case BaseTypeEnum.Deposits
+					Case BaseTypeEnum.Deposit
 						Select Case CrDr
 							Case TransactionNatureEnum.Cheque, TransactionNatureEnum.Cash, _
 								TransactionNatureEnum.Transfer
@@ -606,7 +606,7 @@ Partial Public Class bDailyTransactions
 					Return False
 				End If
 
-				If .BaseType <> BaseTypeEnum.Deposits Then
+				If .BaseType <> BaseTypeEnum.Deposit Then
 					ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0247") & "|"
 					Return False
 				End If

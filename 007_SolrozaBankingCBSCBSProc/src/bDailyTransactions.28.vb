@@ -125,7 +125,7 @@ Partial Public Class bDailyTransactions
                         .CommPattern = objRemit.CommPattern
                         .CommSubPattern = objRemit.CommSubPattern
                     End With
-                ElseIf gBaseType(dblNewAcno) = Enums.EnumClass.BaseAcType.Loan Then
+                ElseIf gBaseType(dblNewAcno) = Enums.EnumClass.BaseTypeEnum.LoanAccounts Then
                     VoucherType = Enums.EnumClass.VoucherTypesEnum.LoanReversalVoucher
                     TrnProcessType = Enums.EnumClass.TransProcessEnum.TrnAuthentication
                     Particulars = String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0386"), lgOrgRecNo, dblOrgAcno)

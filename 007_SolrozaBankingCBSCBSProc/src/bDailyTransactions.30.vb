@@ -21,7 +21,7 @@ Partial Public Class bDailyTransactions
             myCustObj = New bCustomer
             If myAccount.GetRecord(dblLoanAcno, Nothing, 0, 0.0F, True, True) Then
                 sRtnAcName = myAccount.Name
-                If myAccount.BaseType <> BaseTypeEnum.Loans Then
+                If myAccount.BaseType <> BaseTypeEnum.LoanAccounts Then
                     IsValidNewLoanReversalAc = False
                     ' This first message assigns ErrorStr and drops any earlier text. The later
                     ' checks append, so one call can report several reasons separated by "|".
@@ -522,17 +522,17 @@ Partial Public Class bDailyTransactions
                     ' UpdateLoanTranasaction.
                     Select Case CrDr
                         Case TransactionNatureEnum.CashCredit, TransactionNatureEnum.TransferCredit
-                            If myAccount.BaseType = BaseTypeEnum.Loans And TrnType <> TransactionTypeEnum.Loan_Amout_withdrawal_Reversal Then
+                            If myAccount.BaseType = BaseTypeEnum.LoanAccounts And TrnType <> TransactionTypeEnum.Loan_Amout_withdrawal_Reversal Then
                                 UpdateLoanTranasaction()
                             End If
-                            If myAccount.BaseType = BaseTypeEnum.Loans And TrnType = TransactionTypeEnum.Loan_Amout_withdrawal_Reversal Then
+                            If myAccount.BaseType = BaseTypeEnum.LoanAccounts And TrnType = TransactionTypeEnum.Loan_Amout_withdrawal_Reversal Then
                                 UpdateLoanReversalTransactions()
                             End If
                         Case TransactionNatureEnum.CashDebit, TransactionNatureEnum.ClearingDebit, TransactionNatureEnum.TransferDebit
-                            If myAccount.BaseType = BaseTypeEnum.Loans And TrnType <> TransactionTypeEnum.Loan_Amout_withdrawal_Reversal Then
+                            If myAccount.BaseType = BaseTypeEnum.LoanAccounts And TrnType <> TransactionTypeEnum.Loan_Amout_withdrawal_Reversal Then
                                 UpdateLoanTranasaction()
                             End If
-                            If myAccount.BaseType = BaseTypeEnum.Loans And TrnType = TransactionTypeEnum.Loan_Amout_withdrawal_Reversal Then
+                            If myAccount.BaseType = BaseTypeEnum.LoanAccounts And TrnType = TransactionTypeEnum.Loan_Amout_withdrawal_Reversal Then
                                 UpdateLoanReversalTransactions()
                             End If
                     End Select

@@ -453,7 +453,7 @@ Partial Public Class bDailyTransactions
                     End If
                 End If
 
-                If .BaseType <> Solroza.Banking.CBS.Enums.EnumClass.BaseTypeEnum.btGL Then
+                If .BaseType <> Solroza.Banking.CBS.Enums.EnumClass.BaseTypeEnum.GeneralLedgerAccount Then
                     If .AllowAccessFromOtherBranch = 0 Then
                         If gBranchCode(AcNo) <> BranchCode Then
                             isValidAccount = False
@@ -474,7 +474,7 @@ Partial Public Class bDailyTransactions
                     isValidAccount = False
                 End If
 
-                If .BaseType <> BaseTypeEnum.btGL Then
+                If .BaseType <> BaseTypeEnum.GeneralLedgerAccount Then
                     If .ProcessOver = 0 Then
                         isValidAccount = False
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0029") & "|"
@@ -515,7 +515,7 @@ Partial Public Class bDailyTransactions
                 End If
 
                 Select Case .BaseType      ' OFFLine GL, Loans And Customer Posting Not Allowed
-                    Case BaseTypeEnum.btLoans, BaseTypeEnum.btOverDraftLoans, BaseTypeEnum.btCustomer, BaseTypeEnum.btExternalLoans
+                    Case BaseTypeEnum.LoanAccounts, BaseTypeEnum.btOverDraftLoans, BaseTypeEnum.CustomerAccounts, BaseTypeEnum.btExternalLoans
                         If IsValidForOffLine() = False Then
                             isValidAccount = False
                         End If
@@ -602,7 +602,7 @@ Partial Public Class bDailyTransactions
 
                 'More Checks
                 'Currency will be Enterd or Identified 
-                If myAccount.BaseType <> BaseTypeEnum.btGL Then
+                If myAccount.BaseType <> BaseTypeEnum.GeneralLedgerAccount Then
                     If gBranchCode(mvarAcNo) <> mvarBranchCode Then
                         ' The inter-branch account is looked up by currency, branch and the first
                         ' four digits of the account number. For example, account 1234005678 gives

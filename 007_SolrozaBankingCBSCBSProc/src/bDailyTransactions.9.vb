@@ -124,7 +124,7 @@ wteltevia:
                                 End If
                             ' Loan accounts cannot take these debits in cash. The error is
                             ' recorded, but the cheque number is still checked below.
-                            Case EnumClass.BaseTypeEnum.LoanAccount
+                            Case EnumClass.BaseTypeEnum.LoanAccounts
                                 IsValidDebitsCash = False
                                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0102") & "|"
                         End Select
@@ -158,7 +158,7 @@ wteltevia:
                         End If
 
                     Case EnumClass.VoucherTypesEnum.Ecs_Lcp, EnumClass.VoucherTypesEnum.Loan_Credit
-                        If BaseType <> EnumClass.BaseTypeEnum.LoanAccount Then
+                        If BaseType <> EnumClass.BaseTypeEnum.LoanAccounts Then
                             IsValidDebitsCash = False
                             ErrorStr = ErrorStr + GetBusinessMessage(BusinessResource.TransResource, "Trn0103") & "|"
                             ' Returns at once, so the later other-payment, deposit limit and
@@ -286,7 +286,7 @@ wteltevia:
 
             Select Case VoucherType
                 Case EnumClass.VoucherTypesEnum.Ecs_Lcp, EnumClass.VoucherTypesEnum.GoldOrnamentCr, EnumClass.VoucherTypesEnum.MPBS_Reimbersement, EnumClass.VoucherTypesEnum.BankOverdraft, EnumClass.VoucherTypesEnum.Loan_Credit
-                    If BaseType <> EnumClass.BaseTypeEnum.LoanAccount Then
+                    If BaseType <> EnumClass.BaseTypeEnum.LoanAccounts Then
                         IsValidDebitsTransfer = False
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0106") & "|"
                         Exit Function

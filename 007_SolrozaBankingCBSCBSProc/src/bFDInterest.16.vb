@@ -375,10 +375,10 @@ Partial Public Class bFDInterest
                             ' orders, and loans titled "R" are credited through bDailyTransactions
                             ' with remittance details. All other accounts get a direct ledger
                             ' credit.
-                            If CustA_Nature = eAccountType.eCurrentAndSavings AndAlso (BaseType = eAccountBaseType.eDepositBaseType Or BaseType = eAccountBaseType.eInventoryBaseType) Then
+                            If CustA_Nature = eAccountType.eCurrentAndSavings AndAlso (BaseType = BaseTypeEnum.Deposit Or BaseType = BaseTypeEnum.INVENTORY) Then
                                 vIsRemitRtnNode = True
                                 If .RemitDetails Is Nothing Then .RemitDetails = New bTrnRemitDetails
-                                If BaseType = eAccountBaseType.eDepositBaseType Then
+                                If BaseType = BaseTypeEnum.Deposit Then
                                     .VoucherType = VoucherTypesEnum.Cash
                                     .RemitDetails.SUBTRCODE = "BC"
                                 Else

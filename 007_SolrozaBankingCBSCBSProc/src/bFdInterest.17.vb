@@ -322,7 +322,7 @@ Partial Public Class bFDInterest
         Const cModuleName = "ShowExtraLoanDtl"
         Dim CreditAmount As Decimal = pAmount
         Try
-            If pObjAccount.BaseType = BaseTypeEnum.LoanAccount Then
+            If pObjAccount.BaseType = BaseTypeEnum.LoanAccounts Then
                 vsPrincipal3 = pObjAccount.LoanDetails.DuePrinciple - pObjAccount.LoanDetails.RecPrinciple
             ElseIf pObjAccount.BaseType = BaseTypeEnum.Advance Then
             End If
@@ -372,7 +372,7 @@ Partial Public Class bFDInterest
                 ' Other banks leave it at 0, so that step takes nothing.
                 decAppraisalchg = CDec(Val(pObjAccount.AccountMaster.BCIssueCharges & ""))
             End If
-            If pObjAccount.BaseType = BaseTypeEnum.LoanAccount Then
+            If pObjAccount.BaseType = BaseTypeEnum.LoanAccounts Then
                 decPrincipal = pObjAccount.LoanDetails.DuePrinciple - pObjAccount.LoanDetails.RecPrinciple
             ElseIf pObjAccount.BaseType = BaseTypeEnum.Advance Then
                 decPrincipal = pObjAccount.AccountMaster.ClearBalance
@@ -444,7 +444,7 @@ Partial Public Class bFDInterest
 
             decRecInt = decUnRecInt
 
-            If pObjAccount.AccountType.BaseType = BaseTypeEnum.LoanAccount Then
+            If pObjAccount.AccountType.BaseType = BaseTypeEnum.LoanAccounts Then
                 ' Interest up to the working date is only worked out when money is still left
                 ' after the older dues and the account type applies interest at transaction. For
                 ' loans it also needs interest not on an EMI basis, or an EMI basis with

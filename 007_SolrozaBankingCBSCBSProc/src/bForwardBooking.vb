@@ -1461,7 +1461,7 @@ Public Class bForwardBooking
                     End If
 
                     Select Case .BaseType
-                        Case BaseTypeEnum.Deposit, BaseTypeEnum.Loan, BaseTypeEnum.GL, BaseTypeEnum.Subsidiary
+                        Case BaseTypeEnum.Deposit, BaseTypeEnum.LoanAccounts, BaseTypeEnum.GeneralLedgerAccount, BaseTypeEnum.Subsidiary
                             lgOption = New dBankParameters().IsDormantOprationNotAllowed()
                             ' The dormant rule comes from bank parameters. Option 0 allows both
                             ' kinds of dormant account, and any positive option refuses inactive
@@ -1498,7 +1498,7 @@ Public Class bForwardBooking
                         IsValidAccount = False
                         Exit Function
                     End If
-                    If .BaseType = BaseTypeEnum.Loan Or .BaseType = BaseTypeEnum.Deposit Or .BaseType = BaseTypeEnum.GL Then
+                    If .BaseType = BaseTypeEnum.LoanAccounts Or .BaseType = BaseTypeEnum.Deposit Or .BaseType = BaseTypeEnum.GeneralLedgerAccount Then
                         ' Validation changes VoucherType for loan, deposit and GL accounts.
                         ' isValidGeneral has already checked the voucher type by then. Because
                         ' GetRecord validates after loading, the loaded VoucherType is replaced

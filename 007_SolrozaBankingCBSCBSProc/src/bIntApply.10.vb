@@ -297,7 +297,7 @@ Partial Public Class bIntApply
         ' today only and add the number of days after maturity
         Try
             mBaseTypeEnum = gBaseType(pAcno)
-            If mBaseTypeEnum = BaseTypeEnum.eCurrentAccount Then
+            If mBaseTypeEnum = BaseTypeEnum.CurrentAccount Then
                 objAccounts = New bAccounts
                 With objAccounts
                     If .GetRecord(pAcno) = True Then

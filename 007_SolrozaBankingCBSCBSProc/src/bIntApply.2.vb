@@ -22,10 +22,10 @@ Partial Public Class bIntApply
                 dsForIntApplication = objDInt.gDataSetForIntApplication(pDateTime, txtFromAcNo, txtToAcNo, txtFromBr, txtToBr, pFromAcType, pToAcType, pCurrencyCode, mvarBasetype)
             Else
                 If mvarIsForEMIInt Then
-                    dsForIntApplication = objDInt.gDataSetForActypeAndAcTypeBrParameterForEMI(BaseTypeEnum.Loan, mtmpEMItable)
+                    dsForIntApplication = objDInt.gDataSetForActypeAndAcTypeBrParameterForEMI(BaseTypeEnum.LoanAccounts, mtmpEMItable)
                     pDateTime = pWorkingDate
                 Else
-                    dsForIntApplication = objDInt.gDataSetForActypeAndAcTypeBrParameter(BaseTypeEnum.Loan)
+                    dsForIntApplication = objDInt.gDataSetForActypeAndAcTypeBrParameter(BaseTypeEnum.LoanAccounts)
                     pDateTime = pWorkingDate
                 End If
             End If

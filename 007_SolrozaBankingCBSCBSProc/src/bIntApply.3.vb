@@ -19,7 +19,7 @@ Partial Public Class bIntApply
         Dim mstrErrMsg As String = ""
         Try
             objDInt = New CBSData.dIntCalc
-            setToPass = objDInt.gDataSetForActypeAndAcTypeBrParameter(EnumClass.BaseTypeEnum.LoansType)
+            setToPass = objDInt.gDataSetForActypeAndAcTypeBrParameter(EnumClass.BaseTypeEnum.LoanAccounts)
             If Not setToPass Is Nothing Then
                 rsAcTypeBr = setToPass.Tables("AccountTypeBrParam")
                 rsAcType = setToPass.Tables("AccountType")
@@ -199,7 +199,7 @@ Partial Public Class bIntApply
 
                             vnDTVchType = EnumClass.VoucherTypeEnum.DebitInterestApplied
                             ' Loan accounts override the voucher type set just above.
-                            If drAcMst("BaseType") = EnumClass.BaseTypeEnum.LoansType Then
+                            If drAcMst("BaseType") = EnumClass.BaseTypeEnum.LoanAccounts Then
                                 vnDTVchType = EnumClass.VoucherTypeEnum.VOSHGDepositInt
                             End If
                             ' Only cooperative banks record the applied amount back on the account

@@ -341,7 +341,7 @@ Partial Public Class bIntApply
                 For Each drAcMst In rsAcMst.Rows
                     ' Loan accounts also get their loan details updated with the applied amount:
                     ' the requested amount if given, otherwise the full pending amount.
-                    If drAcMst("BaseType") = Enums.EnumClass.BaseTypeEnum.bLoan Then
+                    If drAcMst("BaseType") = Enums.EnumClass.BaseTypeEnum.LoanAccounts Then
                         If pIntInd7 <> 0 Then
                             Call UpdateLoanDetails(CInt(drAcMst("BranchCode")), CDbl(drAcMst("AcNo")), pIntInd7, 0, Nothing)
                         Else

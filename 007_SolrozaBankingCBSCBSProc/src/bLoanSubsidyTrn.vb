@@ -398,7 +398,7 @@ Public Class bLoanSubsidyTrn
             If Not mOutAccounts.GetRecord(pAcNo, Nothing, 0, 0, True, True) Then
                 ErrorStr = ErrorStr & mOutAccounts.ErrorStr : IsValidAccount = False : Exit Function
             End If
-            If mOutAccounts.BaseType <> eAccountBaseType.Loan Then
+            If mOutAccounts.BaseType <> BaseTypeEnum.LoanAccounts Then
                 ErrorStr = ErrorStr & "Given account is not of loan type" : IsValidAccount = False : Exit Function
             End If
             ' A subsidy needs both the subsidy GL account and the subsidy account type set on

@@ -631,7 +631,7 @@ Public Class bSafeCustody
                 End If
                 ' Only safe-deposit-locker and asset accounts may hold custody items; any other
                 ' base type fails.
-                If objAccount.BaseType = BaseTypeEnum.Safe_Deposit_Loacker Or objAccount.BaseType = BaseTypeEnum.Assets Then
+                If objAccount.BaseType = BaseTypeEnum.Locker Or objAccount.BaseType = BaseTypeEnum.Assets Then
 
                 Else
                     IsValidAccount = False

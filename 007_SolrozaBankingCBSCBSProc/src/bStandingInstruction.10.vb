@@ -102,7 +102,7 @@ Partial Public Class bStandingInstruction
                 ' Deposit debits always use deposit number 1. Only scheme nature "D" goes on. Any
                 ' other nature, or a closed deposit, is skipped with no alert, no date change and
                 ' no charge.
-                If BaseType = BaseTypeEnum.bstDeposit Then
+                If BaseType = BaseTypeEnum.Deposit Then
                     tempDepositNumber = 1
                     strDebitDepositNature = GetSchemeNature(rowSI("DrAcType"))
                     If strDebitDepositNature = "D" Then
@@ -134,7 +134,7 @@ Partial Public Class bStandingInstruction
                     'Account Closed
                 Else
                     Dim av As Decimal
-                    If BaseType = BaseTypeEnum.bstDeposit Then
+                    If BaseType = BaseTypeEnum.Deposit Then
                         ' Available amount for a deposit is the deposit amount less part
                         ' withdrawals and penal amount.
                         av = rowSI("DrDepositAmount") - rowSI("DrPartWithdrawal") - rowSI("drPenalAmount")
@@ -242,7 +242,7 @@ Partial Public Class bStandingInstruction
                                             'Closed Account
                                             strUnExecuteAlerts.Append("Credit Account " & rowSI("CreditAcNo") & "  is Closed.")
                                             GoTo GoForNextBlock
-                                        ElseIf BaseTypeCredit = BaseTypeEnum.bstDeposit Then
+                                        ElseIf BaseTypeCredit = BaseTypeEnum.Deposit Then
                                             If rowSI("crDepStatus") = AccountStatusEnum.asClosed Then
                                                 strUnExecuteAlerts.Append("Credit Deposit " & rowSI("CreditAcNo") & "/" & rowSI("DepositNumber") & " is Closed.")
                                                 GoTo GoForNextBlock
@@ -369,7 +369,7 @@ Partial Public Class bStandingInstruction
                             bDailyTrans.VoucherTakenFrom = ModuleTypesEnum.SI
                             bDailyTrans.BranchCode = rowSI("BranchCode")
                             bDailyTrans.TrnProcessType = TransProcessEnum.tpfSI
-                            If BaseType = BaseTypeEnum.bstDeposit And bDailyTrans.Accounts.AccountType.SchemeNature = "D" Then
+                            If BaseType = BaseTypeEnum.Deposit And bDailyTrans.Accounts.AccountType.SchemeNature = "D" Then
                                 bDailyTrans.VoucherType = VoucherTypesEnum.vtfDPositSubstitution
                             Else
                                 bDailyTrans.VoucherType = VoucherTypesEnum.vtfContra
@@ -386,7 +386,7 @@ Partial Public Class bStandingInstruction
 
                             ' A substitution deposit also needs its deposit ledger updated.
                             ' Overdue deposits go through their own save routine.
-                            If BaseType = BaseTypeEnum.bstDeposit And bDailyTrans.Accounts.AccountType.SchemeNature = "D" Then
+                            If BaseType = BaseTypeEnum.Deposit And bDailyTrans.Accounts.AccountType.SchemeNature = "D" Then
                                 bDailyTrans.Accounts.DepositMaster.GetRecord(rowSI("DebitAcno"), tempDepositNumber, 0, Nothing, 0, 0)
                                 If bDailyTrans.Accounts.DepositMaster.IsOverdue Then
                                     bDailyTrans.SaveDepositTransactionForOverdue(0)
@@ -414,9 +414,9 @@ Partial Public Class bStandingInstruction
                                         bDailyTrans.LedgerNumber = rowSI("crLedger")
                                         bDailyTrans.CrDr = TransactionNatureEnum.tnfDebit
                                         bDailyTrans.Particulars = "SI No : " & rowSI("Code") & " " & rowSI("CreditParticulars")
-                                        If BaseTypeCredit = BaseTypeEnum.bstDeposit Then
+                                        If BaseTypeCredit = BaseTypeEnum.Deposit Then
                                             strCreditDepositNature = GetSchemeNature(rowSI("CrAcType"))
-                                        ElseIf BaseTypeCredit = BaseTypeEnum.bstLoan Then
+                                        ElseIf BaseTypeCredit = BaseTypeEnum.LoanAccounts Then
                                             bDailyTrans.VoucherType = VoucherTypesEnum.vtfPAIDVoucher
                                         Else
                                             bDailyTrans.VoucherType = VoucherTypesEnum.vtfContra
@@ -468,7 +468,7 @@ Partial Public Class bStandingInstruction
                                             End If
                                         End If
 
-                                        If BaseTypeCredit = BaseTypeEnum.bstDeposit And strCreditDepositNature = "R" Then
+                                        If BaseTypeCredit = BaseTypeEnum.Deposit And strCreditDepositNature = "R" Then
                                             bDailyTrans.VoucherType = VoucherTypesEnum.vtfRenewalVoucher
                                         End If
                                         ' Loan credits, and cash credit accounts at an RRB bank,
@@ -515,7 +515,7 @@ Partial Public Class bStandingInstruction
 
 
 
-                                        If BaseTypeCredit = BaseTypeEnum.bstDeposit And bDailyTrans.VoucherType <> VoucherTypesEnum.vtfRenewalVoucher Then
+                                        If BaseTypeCredit = BaseTypeEnum.Deposit And bDailyTrans.VoucherType <> VoucherTypesEnum.vtfRenewalVoucher Then
                                             bDailyTrans.SaveDepositTransaction(0, False, 0)
                                         End If
 
@@ -525,7 +525,7 @@ Partial Public Class bStandingInstruction
                                         ' example, netAmt 1500 with an installment of 500 adds 3
                                         ' paid installments. A zero installment amount leaves the
                                         ' count unchanged.
-                                        If BaseTypeCredit = BaseTypeEnum.bstDeposit And strCreditDepositNature = "R" And gBranchCode(rowSI("CreditAcno")) <> rowSI("BranchCode") Then
+                                        If BaseTypeCredit = BaseTypeEnum.Deposit And strCreditDepositNature = "R" And gBranchCode(rowSI("CreditAcno")) <> rowSI("BranchCode") Then
                                             bDeposit = New bDepositMaster
                                             If bDeposit.GetRecord(rowSI("CreditAcno"), rowSI("DepositNumber"), 0, Nothing, 0, 0) = True Then
                                                 bDeposit.DepositAmount = bDeposit.DepositAmount + netAmt
@@ -702,13 +702,13 @@ Partial Public Class bStandingInstruction
                                     bDailyTrans.Supervisor = UserId
                                     bDailyTrans.SystemGenerated = 1
                                     bDailyTrans.TrnProcessType = TransProcessEnum.tpfSI
-                                    If BaseType = BaseTypeEnum.bstDeposit AndAlso strDebitDepositNature = "D" Then
+                                    If BaseType = BaseTypeEnum.Deposit AndAlso strDebitDepositNature = "D" Then
                                         bDailyTrans.VoucherType = VoucherTypesEnum.vtfDPositSubstitution
                                     Else
                                         bDailyTrans.VoucherType = VoucherTypesEnum.vtfContra
                                     End If
                                     bDailyTrans.InsertUpdateRecord(DataUpdateEnum.Insert)
-                                    If BaseType = BaseTypeEnum.bstDeposit AndAlso strDebitDepositNature = "D" Then
+                                    If BaseType = BaseTypeEnum.Deposit AndAlso strDebitDepositNature = "D" Then
                                         bDailyTrans.Accounts.DepositMaster.GetRecord(rowSI("DebitAcno"), tempDepositNumber, 0, Nothing, 0, 0)
                                         bDailyTrans.SaveDepositTransaction(0, False, 0)
                                     End If

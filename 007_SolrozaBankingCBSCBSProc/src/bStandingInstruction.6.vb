@@ -278,7 +278,7 @@ Partial Public Class bStandingInstruction
                                         Else
                                             GoTo EndLoop
                                         End If
-                                    ElseIf Crbase = EnumClass.BaseTypeEnum.Lockers Then
+                                    ElseIf Crbase = EnumClass.BaseTypeEnum.Locker Then
                                         If objLockerAccount.GetRecord(oRow("CreditAcno")) = False Then GoTo EndLoop
                                         If objLockerBranchParameter.GetRecord(objLockerAccount.BranchCode, objLockerAccount.LockerType) Then
                                             If objServiceTax.GetRecord(objLockerBranchParameter.ServicePatternNo) Then
@@ -485,7 +485,7 @@ Partial Public Class bStandingInstruction
                                             End If
 
                                             'Finacle code to pass voucher 32 in case of loan A/c receipt
-                                            If objDailyTransactions.VoucherType = 32 OrElse (BankNature = 11 AndAlso Crbase = EnumClass.BaseTypeEnum.Others) Then
+                                            If objDailyTransactions.VoucherType = 32 OrElse (BankNature = 11 AndAlso Crbase = EnumClass.BaseTypeEnum.OtherAccount) Then
                                                 ' The credit account is reloaded in full before the
                                                 ' loan split is filled.
                                                 objDailyTransactions.Accounts.GetRecordAll(objDailyTransactions.AcNo, Nothing, 0, 0)
@@ -549,7 +549,7 @@ Partial Public Class bStandingInstruction
                                                 objMaster = Nothing
                                             End If
                                         End If
-                                    ElseIf Crbase = EnumClass.BaseTypeEnum.Lockers Then
+                                    ElseIf Crbase = EnumClass.BaseTypeEnum.Locker Then
                                         If objDailyTransactions.Accounts.GetRecord(CDbl(oRow("CreditAcno")), 0, 0, 0, True, True) Then
                                             objDailyTransactions.VoucherType = EnumClass.VoucherTypesEnum.PAYMENTTOLOCKER
                                             objDailyTransactions.TrnType = EnumTransactionType.LockerTrn

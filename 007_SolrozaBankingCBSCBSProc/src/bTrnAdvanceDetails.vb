@@ -389,7 +389,7 @@ Public Class bTrnAdvanceDetails
             ' Interest posted here is moved out of the caller's principal recovery. Example: with
             ' tmpInt 50, LoanRecPrinciple 500 becomes 450, while DueInterest and RecInterest each
             ' grow by 50.
-            If BaseType = BaseTypeEnum.Loans_and_Advances Then
+            If BaseType = BaseTypeEnum.LoansAndAdvances Then
                 rsLoan = New bLoanDetails
                 If rsLoan.GetRecord(accountsil) Then
                     rsLoan.DueSilentCharges = rsLoan.DueSilentCharges + DueSilentCharges
@@ -475,7 +475,7 @@ Public Class bTrnAdvanceDetails
                                 .AcNo = objGlPl.AcNo
                                 .AcType = gAccountType(objGlPl.AcNo)
                             Else
-                                If gBaseType(objDaily.AcNo) = BaseTypeEnum.Loans_and_Advances Then
+                                If gBaseType(objDaily.AcNo) = BaseTypeEnum.LoansAndAdvances Then
                                     'NA
                                 End If
                                 .Amount = .Amount - Amount

@@ -355,7 +355,7 @@ Public Class bTrnClgMultipleCredit
                     End If
                     ' Allowed: the global, loan, operative and term-deposit base types, plus the
                     ' current GL sub-head account type. Any other account adds Msg0145.
-                    If .BaseType = BaseTypeEnum.btGlobal Or .BaseType = BaseTypeEnum.btLoans Or .BaseType = BaseTypeEnum.btOperative Or .BaseType = BaseTypeEnum.btTermDeposit Or .AcType = EnumBaseAcTypes.actypeCurGLSubHead Then
+                    If .BaseType = BaseTypeEnum.btGlobal Or .BaseType = BaseTypeEnum.LoanAccounts Or .BaseType = BaseTypeEnum.btOperative Or .BaseType = BaseTypeEnum.Term_Deposits Or .AcType = EnumBaseAcTypes.actypeCurGLSubHead Then
                         'Deposit Accounts
                     Else 'Other Accounts
                         IsValidAccount = False

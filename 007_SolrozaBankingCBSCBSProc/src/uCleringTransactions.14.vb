@@ -355,7 +355,7 @@ Partial Public Class uCleringTransactions
                 End With
             End If
 
-            If ObjAcType.BaseType = BaseAcTypeEnum.Loan Then
+            If ObjAcType.BaseType = BaseTypeEnum.LoanAccounts Then
                 objLoanDetails = New bLoanDetails
                 If objLoanDetails.GetRecord(Obj.AccountMaster.Acno) Then
                     ' Moves the recovered amounts from the silent dues to the regular dues.

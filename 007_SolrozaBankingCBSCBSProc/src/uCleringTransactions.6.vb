@@ -80,7 +80,7 @@ Partial Public Class uCleringTransactions
                         objTo.CrDr = CrDr
                         objTo.TrnType = TrnType
 
-                        If objDlyPost.Accounts.BaseType = BaseTypeEnum.Loans Then
+                        If objDlyPost.Accounts.BaseType = BaseTypeEnum.LoanAccounts Then
                             objTo.VoucherType = VoucherTypesEnum.LN
                             mvarAmount = objTo.Amount
                             setLoanRecValues()
@@ -144,7 +144,7 @@ Partial Public Class uCleringTransactions
 
                         If objTo.InsertUpdateRecord(DataUpdateEnum.Insert) Then
                             rtnVal = True
-                            If objDlyPost.Accounts.BaseType = BaseTypeEnum.Loans Then
+                            If objDlyPost.Accounts.BaseType = BaseTypeEnum.LoanAccounts Then
                                 ' UpdateTrnLoanDetails needs the auto number and value date of the
                                 ' inserted loan transaction, so it runs only after a successful
                                 ' insert.

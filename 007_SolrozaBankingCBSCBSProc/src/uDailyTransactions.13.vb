@@ -93,17 +93,17 @@ Partial Public Class uDailyTransactions
                     If TrnType >= 26 Or VoucherType = 1011 Or VoucherType = 1012 Then Return True
                     UpdateAccounts = objTrans.UpdateBalance(mvarAcNo, CShort(mvarCrDr), mvarAmount, TrnProcessType, CShort(mvarBaseType), mvarBranchCode)
                     'DD,PO,TR,TB,MT cheque deletions in savings bank F7 account 
-                    If (mvarBaseType = BaseTypeEnum.Deposits Or mvarBaseType = BaseTypeEnum.LoansAndAdvances) And CrDr > 3 And (TrnType = 21 Or TrnType = 15) And GetBankNature() <> BankNature.SB2 And GetBankNature() <> BankNature.SB2LB And GetBankNature() <> BankNature.SB2CB And (ConfigurationManager.AppSettings("BankShortName") & "").ToUpper <> "MIDETIA" Then
+                    If (mvarBaseType = BaseTypeEnum.Deposit Or mvarBaseType = BaseTypeEnum.LoansAndAdvances) And CrDr > 3 And (TrnType = 21 Or TrnType = 15) And GetBankNature() <> BankNature.SB2 And GetBankNature() <> BankNature.SB2LB And GetBankNature() <> BankNature.SB2CB And (ConfigurationManager.AppSettings("BankShortName") & "").ToUpper <> "MIDETIA" Then
                         If VoucherType = VoucherTypesEnum.DemandDrafts Then objTrans.UpdateAccountMastForInd7Int(mvarAcNo, mvarAmount, 1)
                         If VoucherType = VoucherTypesEnum.PayOrders Then objTrans.UpdateAccountMastForInd7Int(mvarAcNo, mvarAmount, 2)
                         ' Every deletion that reaches this line already meets this test, so
                         ' indicator 3 is always applied here. Drafts and pay orders also get 1 or
                         ' 2 from the lines above.
-                        If (mvarBaseType = BaseTypeEnum.Deposits Or mvarBaseType = BaseTypeEnum.LoansAndAdvances) And CrDr > 3 And (TrnType = 21 Or TrnType = 15) And GetBankNature() <> BankNature.SB2 And GetBankNature() <> BankNature.SB2LB And (ConfigurationManager.AppSettings("BankShortName") & "").ToUpper <> "MIDETIA" Then objTrans.UpdateAccountMastForInd7Int(mvarAcNo, mvarAmount, 3) 'stationary cheque
+                        If (mvarBaseType = BaseTypeEnum.Deposit Or mvarBaseType = BaseTypeEnum.LoansAndAdvances) And CrDr > 3 And (TrnType = 21 Or TrnType = 15) And GetBankNature() <> BankNature.SB2 And GetBankNature() <> BankNature.SB2LB And (ConfigurationManager.AppSettings("BankShortName") & "").ToUpper <> "MIDETIA" Then objTrans.UpdateAccountMastForInd7Int(mvarAcNo, mvarAmount, 3) 'stationary cheque
                     End If
 
                     'DD,PO,TR cheque deletions in int sb2 account banks only.
-                    If TrnProcessType = TransProcessEnum.TransDeletion And GetBankNature() = BankNature.SB2 And mvarBaseType = BaseTypeEnum.Deposits And CrDr > 3 And (TrnType = 21 Or TrnType = 15) Then
+                    If TrnProcessType = TransProcessEnum.TransDeletion And GetBankNature() = BankNature.SB2 And mvarBaseType = BaseTypeEnum.Deposit And CrDr > 3 And (TrnType = 21 Or TrnType = 15) Then
                         If VoucherType = VoucherTypesEnum.DemandDrafts Then objTrans.UpdateAccountMastForInd7Int(mvarAcNo, mvarAmount, 1)
                         If VoucherType = VoucherTypesEnum.PayOrders Then objTrans.UpdateAccountMastForInd7Int(mvarAcNo, mvarAmount, 2)
                         If VoucherType = VoucherTypesEnum.Transfer Then objTrans.UpdateAccountMastForInd7Int(mvarAcNo, mvarAmount, 3)
@@ -176,7 +176,7 @@ Partial Public Class uDailyTransactions
                         ' reports False to the caller.
                         UpdateAccountsInsertModeAuthorised = .GLPL.InsertUpdateRecord(DataUpdateEnum.Update)
 
-                    Case BaseTypeEnum.SecuredAdvances, BaseTypeEnum.StaffLoans, BaseTypeEnum.Deposits, BaseTypeEnum.LoansAndAdvances 'status can be 4 (overdraft),2 (secured advance) or 3 (staffloans sec.)
+                    Case BaseTypeEnum.SecuredAdvances, BaseTypeEnum.StaffLoans, BaseTypeEnum.Deposit, BaseTypeEnum.LoansAndAdvances 'status can be 4 (overdraft),2 (secured advance) or 3 (staffloans sec.)
 
                         Select Case CrDr
                             Case TransactionNatureEnum.Cash, TransactionNatureEnum.Local, TransactionNatureEnum.Credit
@@ -224,7 +224,7 @@ Partial Public Class uDailyTransactions
 
             With Accounts
                 Select Case CType(.BaseType, BaseTypeEnum)
-                    Case BaseTypeEnum.SecuredAdvances, BaseTypeEnum.StaffLoans, BaseTypeEnum.Deposits, BaseTypeEnum.LoansAndAdvances
+                    Case BaseTypeEnum.SecuredAdvances, BaseTypeEnum.StaffLoans, BaseTypeEnum.Deposit, BaseTypeEnum.LoansAndAdvances
                         Select Case CrDr
                             Case TransactionNatureEnum.Cash, TransactionNatureEnum.Local, TransactionNatureEnum.Credit
                                 .AccountMaster.ShadowCr += mvarAmount
@@ -279,7 +279,7 @@ Partial Public Class uDailyTransactions
                 UpdateAccountsUpdateMode = True
                 With Accounts
                     Select Case CType(.BaseType, BaseTypeEnum)
-                        Case BaseTypeEnum.SecuredAdvances, BaseTypeEnum.StaffLoans, BaseTypeEnum.Deposits, BaseTypeEnum.LoansAndAdvances
+                        Case BaseTypeEnum.SecuredAdvances, BaseTypeEnum.StaffLoans, BaseTypeEnum.Deposit, BaseTypeEnum.LoansAndAdvances
                             ' Shadow figures are adjusted only for unauthorised, online updation.
                             ' Authorised vouchers already sit in the clear balance.
                             If mvarStatus = TransStatusEnum.UnAuthorisedStatus And TrnProcessType = TransProcessEnum.TransUpdation _
@@ -364,7 +364,7 @@ Partial Public Class uDailyTransactions
                         End Select
                         UpdateAccountsUpdateModeDelete = .GLPL.InsertUpdateRecord(DataUpdateEnum.Update)
 
-                    Case BaseTypeEnum.SecuredAdvances, BaseTypeEnum.StaffLoans, BaseTypeEnum.Deposits, BaseTypeEnum.LoansAndAdvances
+                    Case BaseTypeEnum.SecuredAdvances, BaseTypeEnum.StaffLoans, BaseTypeEnum.Deposit, BaseTypeEnum.LoansAndAdvances
                         Select Case CrDr
                             Case TransactionNatureEnum.Cash, TransactionNatureEnum.Local, TransactionNatureEnum.Credit
                                 .AccountMaster.ClearBalance -= mvarAmount
@@ -404,7 +404,7 @@ Partial Public Class uDailyTransactions
                         End Select
                         UpdateAccountsUpdateModeAutho = .GLPL.InsertUpdateRecord(DataUpdateEnum.Update)
 
-                    Case BaseTypeEnum.SecuredAdvances, BaseTypeEnum.StaffLoans, BaseTypeEnum.Deposits, BaseTypeEnum.LoansAndAdvances
+                    Case BaseTypeEnum.SecuredAdvances, BaseTypeEnum.StaffLoans, BaseTypeEnum.Deposit, BaseTypeEnum.LoansAndAdvances
                         Select Case CrDr
                             Case TransactionNatureEnum.Cash, TransactionNatureEnum.Credit
                                 .AccountMaster.ClearBalance += mvarAmount
@@ -449,7 +449,7 @@ Partial Public Class uDailyTransactions
             With Accounts
                 Select Case CType(.BaseType, BaseTypeEnum)
 
-                    Case BaseTypeEnum.SecuredAdvances, BaseTypeEnum.StaffLoans, BaseTypeEnum.Deposits, BaseTypeEnum.LoansAndAdvances
+                    Case BaseTypeEnum.SecuredAdvances, BaseTypeEnum.StaffLoans, BaseTypeEnum.Deposit, BaseTypeEnum.LoansAndAdvances
                     Case BaseTypeEnum.Cash 'if voucher not authorized, updating deposit master.
                         Select Case CrDr
                             Case TransactionNatureEnum.Cash, TransactionNatureEnum.Local, TransactionNatureEnum.Credit

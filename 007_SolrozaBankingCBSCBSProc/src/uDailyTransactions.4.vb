@@ -899,7 +899,7 @@ Partial Public Class uDailyTransactions
 
                     End If
 
-                    If mvarBaseType = BaseTypeEnum.LoanAccount And TrnProcessType = TransProcessEnum.CoinTran Then
+                    If mvarBaseType = BaseTypeEnum.LoanAccounts And TrnProcessType = TransProcessEnum.CoinTran Then
 
                         If (mvarVoucherType = VoucherTypesEnum.LoanDisbursement Or _
                                 mvarVoucherType = VoucherTypesEnum.LoanRecovery Or _
@@ -946,7 +946,7 @@ Partial Public Class uDailyTransactions
                     End If
 
                     ' Loan reversal updates run only for online postings on coin passing.
-                    If mvarBaseType = BaseTypeEnum.LoanAccount And mvarTrnType = TransactionTypesEnum.LoanRev And Not mvarOffLineInd = OffLineIndEnum.OffLine And TrnProcessType = TransProcessEnum.CoinTran Then
+                    If mvarBaseType = BaseTypeEnum.LoanAccounts And mvarTrnType = TransactionTypesEnum.LoanRev And Not mvarOffLineInd = OffLineIndEnum.OffLine And TrnProcessType = TransProcessEnum.CoinTran Then
                         blnReturn = UpdateLoanRevTransactionsFromAutho()
                     End If
 

@@ -30,7 +30,7 @@ Partial Public Class uDailyTransactions
 				GoTo IsValidErr
 			End If
 			' First-entry and new-period rules apply only to savings and current accounts.
-			If Accounts.BaseType = Enums.EnumClass.BaseAcType.cSavings Or Accounts.BaseType = Enums.EnumClass.BaseAcType.cCurrent Then
+			If Accounts.BaseType = Enums.EnumClass.BaseTypeEnum.SavingAccounts Or Accounts.BaseType = Enums.EnumClass.BaseTypeEnum.CurrentAccount Then
 				'SB/Current Account
 				If IsFirstTrnEntryofTheAc(AcNo) Then
 					If Not isTrnValidForFirstEntry(Accounts.AcType, CrDr, BranchCode, Amount, Accounts.CurrencyCode) Then

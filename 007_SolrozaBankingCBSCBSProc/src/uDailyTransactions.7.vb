@@ -437,7 +437,7 @@ NextSrl2:
 
             End If
             If BankNature = BankConstantEnum.SBAnkConstants.bnkSellanix OrElse BankNature = BankConstantEnum.SBAnkConstants.bnkFields OrElse BankNature = BankConstantEnum.SBAnkConstants.bnkZenvifen OrElse BankNature = BankConstantEnum.SBAnkConstants.bnkTelvobex OrElse BankNature = BankConstantEnum.SBAnkConstants.bnkHealth Then
-                If Accounts.BaseType = BaseTypeEnum.BaseGL Then
+                If Accounts.BaseType = BaseTypeEnum.GeneralLedgerAccount Then
                     ' For these bank natures, a GL account accepts debits only when TrnAllow is 0
                     ' or 2.
                     If Accounts.GLPL.TrnAllow <> 0 AndAlso Accounts.GLPL.TrnAllow <> 2 Then

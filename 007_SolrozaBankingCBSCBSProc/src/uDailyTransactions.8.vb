@@ -72,7 +72,7 @@ Partial Public Class uDailyTransactions
                             If mvarChequeNumber = 0 Then
                                 IsValidMain = IsValidDebitMaxSlipAmount()
                             End If
-                        Case BaseTypeEnum.gLoansAndAdvances
+                        Case BaseTypeEnum.LoansAndAdvances
                             IsValidMain = False
                             ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0102") & "|"
                     End Select
@@ -88,7 +88,7 @@ Partial Public Class uDailyTransactions
                 Case VoucherTypesEnum.gVchIBITPayment, VoucherTypesEnum.gVchIBITReversal
                     If IBIT.IsValid = False Then IsValidMain = False : ErrorStr = ErrorStr & IBIT.ErrorStr
                 Case VoucherTypesEnum.gVchICCPayment, VoucherTypesEnum.gVchBulkPayment 'bug 26666
-                    If tBaseType <> BaseTypeEnum.gLoansAndAdvances Then
+                    If tBaseType <> BaseTypeEnum.LoansAndAdvances Then
                         IsValidMain = False
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0103") & "|"
                         ' Exit Function here returns before IsValidDebitsCash is assigned, so the
@@ -114,7 +114,7 @@ Partial Public Class uDailyTransactions
                 If IsValidForOthPay(False) = False Then IsValidMain = False
             End If
             'Check the limit allowed for a cash withdrawal if the account is a Dep A/C
-            If tBaseType = BaseTypeEnum.gTermDeposits Then
+            If tBaseType = BaseTypeEnum.Term_Deposits Then
                 ' When this flag is 1, the limit is compared with the customer's total deposits
                 ' across all accounts, not with this withdrawal. For example, with a limit of
                 ' 50000.00 and a total of 60000.00, a withdrawal of 100.00 still fails.
@@ -165,7 +165,7 @@ Partial Public Class uDailyTransactions
             Select Case VoucherType
                 Case VoucherTypesEnum.gVchICCPayment, VoucherTypesEnum.gVchBLInterestCharged, VoucherTypesEnum.gVchBLPartialPayment, VoucherTypesEnum.gVchBLServicingReversal, VoucherTypesEnum.gVchBulkPayment 'bug 26666
                     Select Case tBaseType
-                        Case BaseTypeEnum.gLoansAndAdvances
+                        Case BaseTypeEnum.LoansAndAdvances
                             If VoucherType = VoucherTypesEnum.gVchICCPayment Then
                                 If isValidLoanDisbAmount() = False Then IsValidMain = False
                             End If
@@ -185,7 +185,7 @@ Partial Public Class uDailyTransactions
                         If IsValidForOthPay(False) = False Then IsValidMain = False
                     End If
                     'If A/c is GL type then no need to check chq no.
-                    If Not (tBaseType = BaseTypeEnum.gGeneralLedger And ChequeNumber = 0) Then
+                    If Not (tBaseType = BaseTypeEnum.GeneralLedgerAccount And ChequeNumber = 0) Then
                         If IsValidChequeNumber() = False Then IsValidMain = False
                     End If
 
@@ -446,7 +446,7 @@ Exit_IsValidChequeNumber:
                 Case VoucherTypesEnum.gVchLockerRentPay
                     IsValidMain = IsValidLocker()
                 Case VoucherTypesEnum.gVchBLPrincipalRepayment, VoucherTypesEnum.gVchBLInterestServiced, VoucherTypesEnum.gVchBLInterestReversal, VoucherTypesEnum.gVchBLPrincipalReversal, VoucherTypesEnum.gVchARBReleasePayment
-                    If Accounts.BaseType <> BaseTypeEnum.gLoansAndAdvances Then
+                    If Accounts.BaseType <> BaseTypeEnum.LoansAndAdvances Then
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0106") & "|"
                         IsValidMain = False
                         Exit Function
@@ -456,7 +456,7 @@ Exit_IsValidChequeNumber:
                     IsValidMain = False
                     Exit Function
                 Case VoucherTypesEnum.gVchGenericVoucher
-                    If Accounts.BaseType = BaseTypeEnum.gLoansAndAdvances Then
+                    If Accounts.BaseType = BaseTypeEnum.LoansAndAdvances Then
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0102") & "|"
                         IsValidMain = False
                         Exit Function
@@ -465,7 +465,7 @@ Exit_IsValidChequeNumber:
             ' For a credit entry, the account must be a general-ledger account with liability
             ' nature. Each failure returns False at once.
             If CrDr = TransactionNatureEnum.Credit Then
-                If Accounts.BaseType <> BaseTypeEnum.gGeneralLedger Then
+                If Accounts.BaseType <> BaseTypeEnum.GeneralLedgerAccount Then
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0127") & "|"
                     IsValidMain = False
                     Exit Function
@@ -476,7 +476,7 @@ Exit_IsValidChequeNumber:
                     Exit Function
                 End If
             End If
-            If Accounts.BaseType = BaseTypeEnum.gGeneralLedger Then
+            If Accounts.BaseType = BaseTypeEnum.GeneralLedgerAccount Then
                 ' For these bank natures, a GL account must allow cash or transfer. Other bank
                 ' natures skip this test.
                 If GetBankNature() = BankNatureEnum.gIndependentBank OrElse GetBankNature() = BankNatureEnum.PrimaryAgriculturalCoOpBank OrElse GetBankNature() = BankNatureEnum.gPrimaryCoOpBank OrElse GetBankNature() = BankNatureEnum.UrbanCooperativeBank OrElse GetBankNature() = BankNatureEnum.StateCooperative Then
@@ -489,7 +489,7 @@ Exit_IsValidChequeNumber:
                 End If
             End If
             'PAN Number is required
-            If CrDr = TransactionNatureEnum.Debit And VoucherType = VoucherTypesEnum.gVchGenericVoucher And TrnProcessType = TransProcessEnum.gAdd And Accounts.BaseType <> BaseTypeEnum.gGeneralLedger Then
+            If CrDr = TransactionNatureEnum.Debit And VoucherType = VoucherTypesEnum.gVchGenericVoucher And TrnProcessType = TransProcessEnum.gAdd And Accounts.BaseType <> BaseTypeEnum.GeneralLedgerAccount Then
                 If IsPANNoReqd = True Then
                     ' The threshold includes the limit itself. With a limit of 50000, an amount of
                     ' exactly 50000 needs a PAN. When IsPANNoReqd is True, a missing PAN is an

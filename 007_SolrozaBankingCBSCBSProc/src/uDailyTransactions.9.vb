@@ -166,7 +166,7 @@ Partial Public Class uDailyTransactions
         Dim TypeOfAcc As BaseTypeEnum
         Try
             TypeOfAcc = gBaseType(pAcno)
-            If TypeOfAcc = BaseTypeEnum.SavingAccounts Or TypeOfAcc = BaseTypeEnum.CurrentAccounts Then
+            If TypeOfAcc = BaseTypeEnum.SavingAccounts Or TypeOfAcc = BaseTypeEnum.CurrentAccount Then
                 objAcc = New bAccounts
                 If objAcc.GetRecord(pAcno, Nothing, 0, 0, True, True) Then
                     If objAcc.AccountTypeBranch.PassUnderDisWithLimit = 0 Then

@@ -51,7 +51,7 @@ Partial Public Class ClsReport2
                 ' unpaid for 45 days gives 45. If nothing is unpaid, both are null.
                 sbSQL.Append(" ,c.basetype as custbasetype  ,(select MIN(instalmentdate) from LoanRepaymentsSchedule where Acno =a.acno and InstalmentDate <='" & iTrnDate.ToString(SQLDATEFORMAT(False)) & "' and PaymentDate is null ) as MatDate ")
                 sbSQL.Append(" ,case when l.loanmaturitydate <= '" & iTrnDate.ToString(SQLDATEFORMAT(False)) & " ' then 1 else 0 end MaturedLoan,datediff(d,(select MIN(instalmentdate) from LoanRepaymentsSchedule where Acno =a.acno and InstalmentDate <='" & iTrnDate.ToString(SQLDATEFORMAT(False)) & "' and PaymentDate is null ),'" & iTrnDate.ToString(SQLDATEFORMAT(False)) & "') maturedloandays")
-                sbSQL.Append(" from " & mTableName & " l inner join accounts a on l.acno=a.acno and a.basetype=" & BaseTypeEnum.Loans)
+                sbSQL.Append(" from " & mTableName & " l inner join accounts a on l.acno=a.acno and a.basetype=" & BaseTypeEnum.LoanAccounts)
                 sbSQL.Append(" and l.acno  between " & StAcNo & " and " & EndAcNo)
                 ' Null status is tested explicitly because "<> 9" alone would also drop rows
                 ' whose status is null.

@@ -132,7 +132,7 @@ Partial Public Class clsReport4
                         " where " & _
                         " a.Acno=b.Acno and  A.Actype = At.Code and  " & _
                         " c1.Code=a.CustomerNumber and a.Acno=ln.acno and " & GetIsNullForSQL & "(a.Status,0)<>9 and a.BranchCode= " & mbranchcode & " " & strOverdue & " " & _
-                        " and " & strCondition & " and a.basetype = " & EnumClass.BaseTypeEnum.Loan & " " & _
+                        " and " & strCondition & " and a.basetype = " & EnumClass.BaseTypeEnum.LoanAccounts & " " & _
                         " " & strCond & " and ir.Acno=a.Acno and ir.RateType=2 and a.acno between " & mFromAcno & "  and " & mToAcno & " " & strcond1 & " "
 
 

@@ -130,7 +130,7 @@ Partial Public Class clsReport4
                     & "  from " & tableName & " lo   where lo.overdueinstall >= 0 )p on p.acno = Ln.Acno " _
                     & " where " _
                     & " a.Acno=b.Acno and  A.Actype = At.Code and  " _
-                    & " c1.Code=a.CustomerNumber and a.Acno=ln.acno and " & GetIsNullForSQL() & "(a.Status,0)<>9 and a.BranchCode= " & mbranchcode & " " & mCond1 & " " & " and " & tNpaCond & " and a.basetype = " & EnumClass.BaseTypeEnum.Loans & " " _
+                    & " c1.Code=a.CustomerNumber and a.Acno=ln.acno and " & GetIsNullForSQL() & "(a.Status,0)<>9 and a.BranchCode= " & mbranchcode & " " & mCond1 & " " & " and " & tNpaCond & " and a.basetype = " & EnumClass.BaseTypeEnum.LoanAccounts & " " _
                     & " " & mCond & " and ir.Acno=a.Acno and ir.RateType=2 and a.acno between " & mFromAcno & "  and " & mToAcno & " " & str2 & " "
             Else
                 ' Cash credit counts as overdue (1) when the renewal date is before the working

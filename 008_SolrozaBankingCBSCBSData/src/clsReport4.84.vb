@@ -186,7 +186,7 @@ Partial Public Class clsReport4
                 mTmpbl = "#tmpBalances" & Now.ToString("hhmmss") & Int(Rnd() * 1000) & terminalid
                 ' Keeps loan closing balances dated before the period start. PrevMonPrinciple
                 ' below takes one row per account from this table.
-                sbSQL.Append(" select a.acno,b.closingbalance into " & mTmpbl & " from balances b inner join accounts a on b.acno = a.acno and a.basetype=" & BaseTypeEnum.Loans & " ")
+                sbSQL.Append(" select a.acno,b.closingbalance into " & mTmpbl & " from balances b inner join accounts a on b.acno = a.acno and a.basetype=" & BaseTypeEnum.LoanAccounts & " ")
                 sbSQL.Append(" where trndate < '" & StartDte & "' order by a.acno,b.trndate desc ")
                 ExecuteQuery(sbSQL.ToString, False, 180)
                 sbSQL.Length = 0
@@ -358,7 +358,7 @@ Partial Public Class clsReport4
                     " from loandetails group by acno having sum((isnull(dueinterest,0) + isnull(duecharges,0) + isnull(duepenal,0) " & _
                     " + isnull(duesilentinterest,0) + isnull(duesilentcharges,0)) -(isnull(Recinterest,0) + isnull(Reccharges,0) + isnull(Recpenal,0) " & _
                     " + isnull(recsilentinterest,0) + isnull(duesilentcharges,0)))>0 ) d on d.acno=s.acno " & _
-                    " where s.acno = a.acno And s.status <> 9 And s.basetype = " & BaseTypeEnum.Loans & " " & _
+                    " where s.acno = a.acno And s.status <> 9 And s.basetype = " & BaseTypeEnum.LoanAccounts & " " & _
                     " and a.clearbalance<0 " & _
                     " and a.acno between " & mFromAcno & " and " & mToAcno & " "
 

@@ -139,7 +139,7 @@ Partial Public Class clsReport4
                         " where " & _
                         " a.Acno=b.Acno and  A.Actype = At.Code and  " & _
                         " c1.Code=a.CustomerNumber and a.Acno=ln.acno and " & GetIsNullForSQL() & "(a.Status,0)<>9  " & ardesc & " " & _
-                        " and " & cond1 & " and a.basetype = " & EnumClass.BaseTypeEnum.Loans & " " & _
+                        " and " & cond1 & " and a.basetype = " & EnumClass.BaseTypeEnum.LoanAccounts & " " & _
                         " " & scname & " and ir.Acno=a.Acno and ir.RateType=2 and a.acno between " & mFromAcno & "  and " & mToAcno & " " & cond2 & " "
 
             Else

@@ -73,7 +73,7 @@ Partial Public Class clsReport5
             ' For the current-account-only report strBrCodeWithRst is never assigned.
             ' Concatenating Nothing with & yields an empty string, so those queries carry no
             ' branch or SubTypeInd filter.
-            If (FrmBase = eBaseTypes.BT_CURACC) And (ToBase = eBaseTypes.BT_CURACC) Then 'COMBINED OPENED REPORT
+            If (FrmBase = BaseTypeEnum.CurrentAccount) And (ToBase = BaseTypeEnum.CurrentAccount) Then 'COMBINED OPENED REPORT
 
             ElseIf mBranchCode <> HOBRANCHCODE Then
                 ' Non-head-office branches see only their own accounts. Head office uses
@@ -92,7 +92,7 @@ Partial Public Class clsReport5
                 mSqlString.Append(" where i.acno=a.acno and a.basetype<>2 and i.ratetype=2 order by auto desc) ")
             End If
 
-            If (FrmBase = eBaseTypes.BT_CURACC) And (ToBase = eBaseTypes.BT_CURACC) Then
+            If (FrmBase = BaseTypeEnum.CurrentAccount) And (ToBase = BaseTypeEnum.CurrentAccount) Then
                 'COMBINED OPENED REPORT
                 If DBType = DataBaseTypeEnum.Oracle Then
                     mSqlString.Append("select a.BranchCode,a.CustomerNumber,a.Acno,a.Name,a.Openingdate,a.ClosingDate," & regDateQuery & " ")
@@ -131,7 +131,7 @@ Partial Public Class clsReport5
                 If pRptType = 1 Then
                     mSqlString.Append(" and a.openingdate between '" & GetDateStringForSQL(StDate, False) & "' and  '" & GetDateStringForSQL(EnDate, False) & "' and c.code >0  ")
                     strHead = "Account Open  Register As On"
-                    If (FrmBase = eBaseTypes.BT_CURACC) And (ToBase = eBaseTypes.BT_CURACC) Then
+                    If (FrmBase = BaseTypeEnum.CurrentAccount) And (ToBase = BaseTypeEnum.CurrentAccount) Then
 
                     Else
                         Dim strSubQry3 As String = ""
@@ -287,7 +287,7 @@ SkipAcenoFilter:
                     mSqlString.Append(" or (" & GetIsNullForSQL() & "(a.status,0)=9")
                     mSqlString.Append(" and a.ClosingDate Between '" & GetDateStringForSQL(StDate, False) & "' and  '" & GetDateStringForSQL(EnDate, False) & "'))  and c.code >0  ")
                 End If
-                If FrmBase <= eBaseTypes.BT_DEPOSIT AndAlso ToBase >= eBaseTypes.BT_DEPOSIT Then
+                If FrmBase <= BaseTypeEnum.Deposit AndAlso ToBase >= BaseTypeEnum.Deposit Then
                     If DBType = DataBaseTypeEnum.Oracle Then
                         ' UNION ALL pairs columns by position, not by name. Every arm must list
                         ' the same number of columns in the same order as the first arm.
@@ -485,7 +485,7 @@ SkipAcenoFilter:
                 Select Case pRptType
                     Case 1
                         strHead = "Account Open  Register As On"
-                        If (FrmBase = eBaseTypes.BT_CURACC) And (ToBase = eBaseTypes.BT_CURACC) Then
+                        If (FrmBase = BaseTypeEnum.CurrentAccount) And (ToBase = BaseTypeEnum.CurrentAccount) Then
 
                         Else
                             Dim strSubQry3 As String = ""
@@ -535,7 +535,7 @@ SkipAcSelectQry:
                     mSqlString.Append(" order by a.acno")
                 End If
             End If
-            If (FrmBase = eBaseTypes.BT_CURACC) And (ToBase = eBaseTypes.BT_CURACC) Then 'COMBINED OPENED REPORT
+            If (FrmBase = BaseTypeEnum.CurrentAccount) And (ToBase = BaseTypeEnum.CurrentAccount) Then 'COMBINED OPENED REPORT
 
                 mSqlString2.Append(" select distinct c.alphacode ," & GetIsNullForSQL() & "(case  when " & GetIsNullForSQL() & "(a.status,0) <> 9 And (" & GetIsNullForSQL() & "(a.status,0) = 9 And a.ClosingDate is not null) then Count(a.Acno) end,0) as NoofOpen, " & GetIsNullForSQL() & "(case  when a.status = 9 And (" & GetIsNullForSQL() & "(a.status,0) = 9 And a.ClosingDate is not null) then Count(a.acno) end,0) as NoofClos ,a.status ,a.AcType  ")
                 mSqlString2.Append(" from accounttype c,Accounts a LEFT outer join users op ON a.operator=op.code LEFT outer join users sp ON a.supervisor=sp.code ")
@@ -601,12 +601,12 @@ SkipAcSelectQry:
                         ' A deposit-only range and a mixed range that includes deposits both set
                         ' BASETYPE to the deposit value; only the column labels differ. Any other
                         ' range sets it to 0.
-                        If (FrmBase = eBaseTypes.BT_DEPOSIT) AndAlso (ToBase = eBaseTypes.BT_DEPOSIT) Then ' deposit Account
-                            rptObj.m_Report.DataDefinition.FormulaFields("BASETYPE").Text = CStr(eBaseTypes.BT_DEPOSIT)
+                        If (FrmBase = BaseTypeEnum.Deposit) AndAlso (ToBase = BaseTypeEnum.Deposit) Then ' deposit Account
+                            rptObj.m_Report.DataDefinition.FormulaFields("BASETYPE").Text = CStr(BaseTypeEnum.Deposit)
                             CType(rptObj.m_Report.ReportDefinition.ReportObjects("lblLimitAmount"), TextObject).Text = "Deposit amount"
                             CType(rptObj.m_Report.ReportDefinition.ReportObjects("lblDrRate"), TextObject).Text = "Cr Rate(%)"
-                        ElseIf (FrmBase <= eBaseTypes.BT_DEPOSIT) AndAlso (ToBase >= eBaseTypes.BT_DEPOSIT) Then
-                            rptObj.m_Report.DataDefinition.FormulaFields("BASETYPE").Text = CStr(eBaseTypes.BT_DEPOSIT)
+                        ElseIf (FrmBase <= BaseTypeEnum.Deposit) AndAlso (ToBase >= BaseTypeEnum.Deposit) Then
+                            rptObj.m_Report.DataDefinition.FormulaFields("BASETYPE").Text = CStr(BaseTypeEnum.Deposit)
                             CType(rptObj.m_Report.ReportDefinition.ReportObjects("lblLimitAmount"), TextObject).Text = "Limit/Deposit amount"
                             CType(rptObj.m_Report.ReportDefinition.ReportObjects("lblDrRate"), TextObject).Text = "Dr/Cr Rate(%)"
                         Else

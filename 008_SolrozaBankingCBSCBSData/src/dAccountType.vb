@@ -221,7 +221,7 @@ Public Class dAccountType
                 End If
             End If
 
-            If intBaseType = BaseTypeEnum.FD Then
+            If intBaseType = BaseTypeEnum.FixedDeposit Then
                 ' A blank scheme nature adds no filter. Here the comparison is case-sensitive,
                 ' unlike the upper-cased currency filter.
                 If Not mSchemeNAture.Trim = "" Then
@@ -370,7 +370,7 @@ Public Class dAccountType
 
         Try
             ' The enum members go into the SQL text as their numeric values.
-            SQLString = " Select Code,AlphaCode,BaseType from AccountType where BaseType = " & BaseTypeEnum.FD & " and ForwardIntCheque = 1 " & _
+            SQLString = " Select Code,AlphaCode,BaseType from AccountType where BaseType = " & BaseTypeEnum.FixedDeposit & " and ForwardIntCheque = 1 " & _
             " and cummulativenoncummulative = " & FDCummEnum.NonCummulative
 
             GetAcTypeListForFwdIntChq = Me.OpenDataTable(SQLString, TableName, True)
@@ -445,7 +445,7 @@ Public Class dAccountType
     Public Function GetAcTypeForFDRDDeposit(ByRef pScheme As String) As DataTable
         Dim SQLString As String
         Try
-            SQLString = dbHelper.GetSelectQuery("accounttype") & " where basetype = " & BaseTypeEnum.FD & _
+            SQLString = dbHelper.GetSelectQuery("accounttype") & " where basetype = " & BaseTypeEnum.FixedDeposit & _
           " and UPPER(schemenature) = '" & EscapeSqlText(pScheme.ToUpper) & "' "
             Return OpenDataTable(SQLString, TableName, True)
         Catch Excep As Exception
@@ -647,7 +647,7 @@ Public Class dAccountType
 
         Try
             SQLString = "SELECT  Code,Alphacode FROM AccountType " & _
-                        "WHERE BaseType= " & BaseTypeEnum.FD & " " & _
+                        "WHERE BaseType= " & BaseTypeEnum.FixedDeposit & " " & _
                         "ORDER BY Code"
             dt = OpenDataTable(SQLString, TableName, True)
             Return dt
@@ -1466,7 +1466,7 @@ Public Class dAccountType
             ' The subquery limits the delete to types of pBaseType, and for FD to the given scheme
             ' nature. The currency condition after it applies to the alert rows.
             SQLStr.Append("Delete from AcTypeAlertParameters  where AcType in (select code from accounttype where basetype=" & pBaseType)
-            If pBaseType = BaseTypeEnum.FD Then
+            If pBaseType = BaseTypeEnum.FixedDeposit Then
                 SQLStr.Append(" and UPPER(schemenature)='" & EscapeSqlText(pSchemeNature.Trim.ToUpper) & "' ")
             End If
             SQLStr.Append(")")
@@ -1486,7 +1486,7 @@ Public Class dAccountType
             SQLStr.Append(" from accounttype at, AcTypeAlertParameters ap ")
             SQLStr.Append(" where at.Code <> " & pAcType)
             SQLStr.Append(" and at.BaseType=" & pBaseType & " and UPPER(at.currencycode)='" & EscapeSqlText(pCurrencyCode.Trim.ToUpper) & "' ")
-            If pBaseType = BaseTypeEnum.FD Then
+            If pBaseType = BaseTypeEnum.FixedDeposit Then
                 SQLStr.Append(" and UPPER(at.schemenature)='" & EscapeSqlText(pSchemeNature.Trim.ToUpper) & "' ")
             End If
             SQLStr.Append(" and ap.AcType=" & pAcType & " and UPPER(at.currencycode)='" & EscapeSqlText(pCurrencyCode.Trim.ToUpper) & "' ")

@@ -25,7 +25,7 @@ Partial Public Class dDCBTdStatement
     ''' </summary>
     Private Function GetIntRecDate(ByVal mAcno As Long)
         Dim rs As DataTable = New DataTable
-        If GetBaseType(mAcno) = ACBaseTypeEnum.Loans Then    'Loan Account
+        If GetBaseType(mAcno) = BaseTypeEnum.LoanAccounts Then    'Loan Account
             rs = OpenDataTable("select top 1 PaymentDate from LoanRepaymentsSchedule where acno=" & mAcno, "", True)
             If rs.Rows.Count <> 0 Then
                 GetIntRecDate = rs.Rows(0)("PaymentDate")

@@ -27,12 +27,12 @@ Partial Class dDailytransactions
             Dim bWorkingDate As Date = getBankWorkingDate()
             ' This count only gates the detail queries. A customer whose only other accounts are
             ' loans, advances or lockers with nothing due still returns False.
-            query = "select count(acno) from accounts where basetype in (" & BaseTypeEnum.Advance & "," & BaseTypeEnum.Loan & "," & BaseTypeEnum.Locker & ") and customernumber=" & custID & " and acno <> " & acno
+            query = "select count(acno) from accounts where basetype in (" & BaseTypeEnum.Advance & "," & BaseTypeEnum.LoanAccounts & "," & BaseTypeEnum.Locker & ") and customernumber=" & custID & " and acno <> " & acno
             If ExecuteScalar(query, True) > 0 Then
                 ' Accounts with status 9 are skipped in every detail query. Each half of the union
                 ' is an ungrouped SUM, so it yields a row even with no matches. Its dueamount is
                 ' then NULL, which Val turns into 0 and skips.
-                query = "select sum(ld.overdue5) dueamount," & BaseTypeEnum.Loan & " basetype from accounts a inner join loandetails ld on a.customernumber=" & custID & " and " & GetIsNullForSQL() & "(a.status,0) <> 9 and a.acno = ld.acno and ld.overdue5 > 0 " _
+                query = "select sum(ld.overdue5) dueamount," & BaseTypeEnum.LoanAccounts & " basetype from accounts a inner join loandetails ld on a.customernumber=" & custID & " and " & GetIsNullForSQL() & "(a.status,0) <> 9 and a.acno = ld.acno and ld.overdue5 > 0 " _
                           & " union " _
                           & " select sum(abs(currentbd)) dueamount," & BaseTypeEnum.Advance & " basetype from accounts a inner join accountmaster am on a.basetype=" & BaseTypeEnum.Advance & " and a.acno =am.acno and a.customernumber=" & custID & " and " & GetIsNullForSQL() & "(a.status,0) <> 9 and abs(am.currentbd) > 0 "
 
@@ -41,7 +41,7 @@ Partial Class dDailytransactions
                     For Each dr As DataRow In dtCust.Rows
                         If Val(dr("dueamount") & "") > 0 Then
                             Select Case dr("Basetype")
-                                Case BaseTypeEnum.Loan
+                                Case BaseTypeEnum.LoanAccounts
                                     warningMsg &= " Customer is having Loan Account Due of " & Val(dr("dueamount") & "").ToString("0.00") & "|"
                                 Case BaseTypeEnum.Advance
                                     warningMsg &= " Customer is having Advance Account Due of " & Val(dr("dueamount") & "").ToString("0.00") & "|"

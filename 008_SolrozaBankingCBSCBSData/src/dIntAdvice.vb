@@ -841,7 +841,7 @@ Partial Public Class dIntAdvice
                         " a.IntApplyDate , a.isodafterapply from intapplieddetails a, accountmaster b," & _
                         " accounts c, AccountType AT " & _
                         " Where C.AcType = AT.Code and c.currencycode=at.currencycode And a.AcNo = b.AcNo" & _
-                        " And a.AcNo = c.AcNo   and c.basetype in (" & BaseTypeEnum.Saving & "," & BaseTypeEnum.Current & ")" & _
+                        " And a.AcNo = c.AcNo   and c.basetype in (" & BaseTypeEnum.SavingAccounts & "," & BaseTypeEnum.CurrentAccount & ")" & _
                         " and a.branchcode between " & StartBranch & " and " & EndBranch & _
                         " and a.intapplydate between '" & GetDateStringForSQL(StartDate, False) & "'" & _
                         " and '" & GetDateStringForSQL(EndDate, False) & "' and a.acno between " & StartAcNo & _
@@ -860,7 +860,7 @@ Partial Public Class dIntAdvice
                         " a.IntApplyDate , a.isodafterapply, crp.Rate1 from intapplieddetails a, accountmaster b left outer join  " & _
                         " CreditRatePattern crp on b.crpattern=crp.code and '" & GetDateStringForSQL(EndDate, False) & "' between startingdate and endingdate, accounts c, AccountType AT " & _
                         " Where C.AcType = AT.Code and c.currencycode=at.currencycode And a.AcNo = b.AcNo" & _
-                        " And a.AcNo = c.AcNo   and c.basetype in (" & BaseTypeEnum.Saving & "," & BaseTypeEnum.Current & ")" & _
+                        " And a.AcNo = c.AcNo   and c.basetype in (" & BaseTypeEnum.SavingAccounts & "," & BaseTypeEnum.CurrentAccount & ")" & _
                         "   and a.branchcode between " & StartBranch & " and " & EndBranch & _
                         " and a.intapplydate between '" & CDate(StartDate).ToString(SQLDATEFORMAT(False)) & _
                         "'  and '" & CDate(EndDate).ToString(SQLDATEFORMAT(False)) & "'   and a.acno between " & StartAcNo & " and " & EndAcno & " order by a.acno,a.intapplydate "

@@ -632,7 +632,7 @@ Public Class dManagerView : Inherits DataCommon
                         Else
                             ' GL types read GLPL clear plus pending balance when pBranchCode is
                             ' 9999, and BranchGLPL closing balance for one branch otherwise.
-                            If drAcType("BaseType") = EnumClass.BaseTypeEnum.GL Then
+                            If drAcType("BaseType") = EnumClass.BaseTypeEnum.GeneralLedgerAccount Then
                                 If pBranchCode = 9999 Then
                                     stBrWhere = ""
                                     stGLAcs = "GLPL"
@@ -925,7 +925,7 @@ Public Class dManagerView : Inherits DataCommon
                                 ' we are trying to get the amount that is not provided for ..in the last cond.../int rec.;..IntInd and FDInd...
                                 Try
                                     If getBankNature() = EnumClass.BankNatureEnum.RenroRenNidhiLtd Then
-                                        If drAcType("BaseType") = EnumClass.BaseTypeEnum.Recurring OrElse drAcType("BaseType") = EnumClass.BaseTypeEnum.Loans Then
+                                        If drAcType("BaseType") = EnumClass.BaseTypeEnum.Recurring OrElse drAcType("BaseType") = EnumClass.BaseTypeEnum.LoanAccounts Then
                                             drBalTally("IntPayableGLNo") = drAcType("InterestReceivableGLAcno")
                                             drBalTally("TotIntPayable") = IIf(IsDBNull(rsSubRptOD.Rows(0)("TotIntInd7")), 0, -rsSubRptOD.Rows(0)("TotIntInd7"))
                                             drBalTally("IntPayableGLBalance") = GetAccountBalance(IIf(IsDBNull(drAcType("InterestReceivableGLAcno")), 0, drAcType("InterestReceivableGLAcno")), pBranchCode, True)
@@ -1446,7 +1446,7 @@ Public Class dManagerView : Inherits DataCommon
                                 NoTotInt = True
                             End If
                         Else
-                            If drAcType("BaseType") = EnumClass.BaseTypeEnum.GL Then
+                            If drAcType("BaseType") = EnumClass.BaseTypeEnum.GeneralLedgerAccount Then
                                 If pBranchCode = 9999 Then
                                     stBrWhere = ""
                                     stGLAcs = "GLPL"
@@ -1712,7 +1712,7 @@ Public Class dManagerView : Inherits DataCommon
                                     ' negated (250 becomes -250). Exceptions are swallowed and the
                                     ' row is still added.
                                     If bankNat = EnumClass.BankNatureEnum.RenroRenNidhiLtd Then
-                                        If drAcType("BaseType") = EnumClass.BaseTypeEnum.Recurring OrElse drAcType("BaseType") = EnumClass.BaseTypeEnum.Loans Then
+                                        If drAcType("BaseType") = EnumClass.BaseTypeEnum.Recurring OrElse drAcType("BaseType") = EnumClass.BaseTypeEnum.LoanAccounts Then
                                             drBalTally("IntPayableGLNo") = drAcType("InterestReceivableGLAcno")
                                             drBalTally("TotIntPayable") = IIf(IsDBNull(rsSubRptOD.Rows(0)("TotIntInd7")), 0, -rsSubRptOD.Rows(0)("TotIntInd7"))
                                             drBalTally("IntPayableGLBalance") = GetAccountBalance(IIf(IsDBNull(drAcType("InterestReceivableGLAcno")), 0, drAcType("InterestReceivableGLAcno")), pBranchCode, False)
