@@ -430,10 +430,7 @@ Public Class EnumClass
         LimitAccount_Pass
         AccountOpening
         Supervisor
-        Mark
-        UnMark
         None
-        CorrectionPass
         _NA
         NEW_RECORD
         OLD_RECORD
@@ -447,7 +444,6 @@ Public Class EnumClass
         ClosingOdAutho
         LimitAuthorisation
         Correction_Pass
-        LimitAutho
         LimitModification
         Limit_Acc_Security
         Limit_Acc
@@ -455,7 +451,6 @@ Public Class EnumClass
         FirstUserModified
         FirstUserAddNew
         AllPass
-        Delete
         Correction
         FixedDeposit
         DeleteAuthorisation
@@ -494,14 +489,12 @@ Public Class EnumClass
         TDClose
         CallBackAccount
         UserCorrectionAutho
-        StandingInstructionAutho
         StandingInstructionCancellationAutho
         SignatureCorrectionHO
         BillsLimitAmenwal
         BillsAuthorise
         OCCPaymentAuthorise
         OCCCancellationAuthorise
-        OCBCReceiveAutho
         BillsDueDateChange
         OBCEntryAuthorise
         OBCPaymentAuthorise
@@ -515,8 +508,6 @@ Public Class EnumClass
         IBCChequeCancellationAuthorise
         BillIBC
         ICCReceiveAutho
-        LienAutho
-        LienCancellationAuthoNo
         HBLFIVLSuretingEntry
         HBLFIVLSuretingCorrection
         Slip_Dd_Autho
@@ -583,31 +574,19 @@ Public Class EnumClass
         BankCreditLine
         BankCreditLineModify
         transfervoucher
-        accountopen
-        accountcorrection
         customeropen
-        customercorrection
         chequebookIssue
         ChequeBookDelete
         StopPaymentspecific
         StopPayRevokeIssue
         NewLimitSanctioned
-        LimitCorrection
         LienNoting
         LienRelease
         StandingInstructionAdd
-        standingInstructionCorDel
         OCCBooking
         OCCPurchase
-        OBCBooking
         OBCPurchase
-        OBCDiscount
         OCCOBCReceipt
-        ICCBooking
-        ICCCancel
-        IBCBooking
-        IBCCancel
-        IBCReceipt
         ICCRemitToOwnBR
         CreditLineCustBased
         DDSTDRenewal
@@ -622,37 +601,22 @@ Public Class EnumClass
         AT_CLOSE_ACCOUNTS
         AT_UN_FREEZE_CUSTOMER
         AT_Freeze_Customer
-        AL_CheckBookIssue
         AL_INWARD_CLEARING_STOP_CHEQUE
-        UnMarkCallBackAccount
         ChequeLeftAuthorisation
         Modification
         Deletion
         Create
-        AuthoIBCCharges
-        AuthoIBCRelease
-        AuthoIBCCancel
-        ICCCheckCancel
-        LienCancelAutho
         LimitPass
         LimitVerification
         LimitAccount
         LimitAccountDeletion
-        OCCOBC_RECEIVE
         NewAcCustomer
         NewAccount
         ModifyAcCustomer
         ModifyAccount
         ModifyCustomer
-        AuthoStandingInstruction
-        AuthoStandingInstructionDelete
         StopPayRv
         StopPayRvFC
-        DayBookAutho
-        PurchaseAutho
-        DiscountingAutho
-        EntryAuthorise
-        PurchaseAuthorise
     End Enum
 
     Public Enum AuthOptionsEnum
@@ -5486,23 +5450,17 @@ Public Class EnumClass
         TransferTransactionOpr
         InterestPostProcess
         ManualCash
-        xxRemittance
         SystemGenEOD
         SavingTraslation
         EntryfromFront
-        System
         AccountClosing
         PouchedTransaction
         DuplicateCardIssueCharges
         CR_TRN
-        EDIT_TRN
         Authorisation
-        tpClearing
         SystemProcess
         UserProcess
-        Others
         BCCTT_Transfer
-        TransClearing
         CashierMovement
         TransferCredit
         OtherScreen
@@ -5516,14 +5474,12 @@ Public Class EnumClass
         Supervisor
         SchedulerProcess
         AutoTransfer
-        TrnReversalProcess
         Correction
         Modification
         BooingCounter
         BookingCounterWrkFlow
         ClearingPostCredit
         ClgMultipleCreditInsert
-        Financial
         ClgNonCBS
         BatchProcessing
         CashBased
@@ -5533,24 +5489,16 @@ Public Class EnumClass
         Add
         ProcTransCash
         ProcTransPayment
-        ProcTransClearing
-        ProcTransTransfer
         ProcTransVoucher
         DataEntry
         Verification
-        Delete
         UndoDelete
         AccountEntry
-        AuthorisationMode
         VoucherEntry
         TransactionSequence
         vouchercancel
         Rejected
-        Modify
-        UpdateAutho
         ImmediateAuthorise
-        UpdateReject
-        UpdateDelete
         Process
         Normal
         Cleared
@@ -5558,11 +5506,9 @@ Public Class EnumClass
         CPCSPosted
         TP_MainTransaction
         tpProvision
-        tpAuthorisation
         UnusualTransaction
         SystemGeneratedTransaction
         CBSGenerated
-        Authorise
         Allotment
         Reallotment
         TrnAuthentication
@@ -5576,7 +5522,6 @@ Public Class EnumClass
         PrintSettlements
         eInsertTransaction
         eUpdateTransaction
-        BackDatedAuthorise
         BackDatedEntry
         BackDatedDeleted
         ClearingBatchDeletion
@@ -5586,7 +5531,6 @@ Public Class EnumClass
         Remittance
         CBSPostings
         Loading
-        tsAuthorisation
         AdhocTrn
         JournalForeign
         FromEOD
@@ -5599,17 +5543,11 @@ Public Class EnumClass
         TrnWaitingAuth_FromFS
         OtherBranchTransAuth
         Present_Trn
-        Delete_Trn
-        Modify_Trn
-        TrnEntry
         OnDayTransaction
         OnDayPassing
         OnDayReversal
-        DayBeginTrn
         AutomaticTransaction
-        Transfer
         tpAutoCharges
-        Batch
         FinancialTransaction
         ExecutionThroughTrialBal
         InterestProcessing
@@ -5618,13 +5556,11 @@ Public Class EnumClass
         FDInterest
         OnlineProcess
         ForFDInterestProvision
-        DayEnd
         WaitingForCashAuthorisation
         WaitingForBackOfficeAuthorisation
         AutoJV
         DayBegin
         Posting
-        SystemGenerated
         InterBranch
         ReverseCreditAfterMaturity
         GuaranteeIssueApprop
@@ -5637,57 +5573,39 @@ Public Class EnumClass
         iCBS
         BankProcess
         DeptNonDeptOtherSimpleChgs
-        Interest
         enmNonBatchTransaction
         Individual_Transaction
         Regular
-        eSystemGenerated
         EntriesFromOtherDept
         BankTransfer
         INWARDS
         DayEndProcess
-        EODProcesses
         NPAProvision
-        EndOfDay
-        enuBatchProcess
         enuNpaCalculation
         Cash_DR_Payment_1
         Transfer_Dr_5
         PassingOrRejecting
         internalTransfer
-        tpfSI
         tpfForRepayment
-        eSystemGeneratedTransaction
         SI
         ProcessByAutoRun
         OtherTransactions
-        AutoTransaction
         Silent
         OptionCR
-        EntryMode
         RBI
         TransferVoucher
         IBC
-        enmClearing
-        General
-        Clearing
-        ptOnLine
         ClearingTransaction
         GeneralTransaction
         TransInserted
         TransGenVchNo
-        TransDeleted
         TransChanged
-        TransAuthorised
         BackDatedAuthorisation
         RevokeAuthorisation
         FrontDesk
         RefNonAuthorisation
-        TransAuthorisation
         TransThroughJournals
         TransInComplete
-        TransRejection
-        TransDeletion
         TransUpdation
         GeneralTransReverse
         DayClosing
@@ -5695,19 +5613,14 @@ Public Class EnumClass
         ConfirmationAfterFinalPosting
         ConfirmationWithFinalPosting
         ConfirmationAfterFinalApproval
-        Automatic
         Inward_OverDifferences
         GenTransferEntries
         PrimaryTransactions
         ControlledTransactions
-        Autho
-        AuthoriseProcess
         CBS_CashBookTrans
         LockerRent
         LockerSystemEntry
         CrossCurrency
-        Transaction_Entry
-        Transaction_Authorisation
         Transaction_Cancel
         ThroughVouchar
         EntryTransPassing
@@ -5717,14 +5630,8 @@ Public Class EnumClass
         Authorised_Transaction
         TransactionUnderEntry
         TransTypeBalancing
-        cNotSet
-        cEntered
-        cReversed
         byParameter
         prcInstruction
-        gAdd
-        gDelete
-        gEdit
         RealTransaction
         Vouchers
         Simulator

@@ -136,7 +136,7 @@ Partial Public Class BusinessCommon
                 .TDBatchNumber = pObjDailyTrn.TDBatchNumber
                 .ScrollID = pObjDailyTrn.ScrollID
                 .Authorised = 1
-                .TrnProcessType = EnumClass.TransProcessEnum.xxRemittance
+                .TrnProcessType = EnumClass.TransProcessEnum.Remittance
                 .Status = 0
                 .SystemGenerated = 1
                 .AuthorisationNode = pObjDailyTrn.EntryNode

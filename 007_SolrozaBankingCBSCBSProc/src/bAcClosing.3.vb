@@ -172,7 +172,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                                 .AuthorisationTime = Now
                                 .AuthorisationNode = 1
                                 .DenominationFlag = 1
-                                .TrnProcessType = TransProcessEnum.System
+                                .TrnProcessType = TransProcessEnum.SystemProcess
                                 .VoucherTakenFrom = ModuleTypesEnum.Vouchers
                                 .VoucherType = VoucherTypesEnum.BDAC
 

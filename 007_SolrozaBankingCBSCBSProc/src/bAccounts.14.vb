@@ -394,7 +394,7 @@ Partial Public Class bAccounts
             If trnProcessType = EnumClass.TransProcessEnum.CR_TRN Then
                 dblBalance = dblBalance + pTrnAmt
                 dblCrAmount = dblCrAmount + pTrnAmt
-            ElseIf trnProcessType = EnumClass.TransProcessEnum.EDIT_TRN Then
+            ElseIf trnProcessType = EnumClass.TransProcessEnum.Modification Then
                 dblBalance = dblBalance + pTrnAmt - decOldTrnAmount
                 dblCrAmount = dblCrAmount + pTrnAmt - decOldTrnAmount
             End If

@@ -475,7 +475,7 @@ Public Class bBankWiseCheques
                         .ChequeDate = WorkingDate
                         .SystemGenerated = 1
                         .EntryNode = NodeID
-                        .TrnProcessType = TransProcessEnum.tpClearing
+                        .TrnProcessType = TransProcessEnum.ClearingTransaction
                         .InsertUpdateRecord(DataUpdateEnum.Insert)
                         ' This overwrites any earlier VoucherGenMsg instead of appending to it.
                         VoucherGenMsg = "Diff Voucher Generated,Acno:" & GLAc1 & " Trans Rec#:" & .TrnAuto & ",Trans Amount:" & CStr(Math.Abs(crTrnAmount)) & "||"
@@ -490,7 +490,7 @@ Public Class bBankWiseCheques
                         Else
                             .CrDr = TransactionNatureEnum.Debit
                         End If
-                        .TrnProcessType = TransProcessEnum.tpClearing
+                        .TrnProcessType = TransProcessEnum.ClearingTransaction
                         .InsertUpdateRecord(DataUpdateEnum.Insert)
                         VoucherGenMsg = VoucherGenMsg & "Diff Voucher Generated,Acno:" & GLAc2 & " Trans Rec#:" & .TrnAuto & _
                         "|,Trans Amount:" & CStr(Math.Abs(crTrnAmount))

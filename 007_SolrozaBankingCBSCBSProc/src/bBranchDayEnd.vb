@@ -529,7 +529,7 @@ Public Class bBranchDayEnd
                 ' supervisor and one terminal as both entry and authorisation node.
                 .Status = TransStatusEnum.Authorised
                 .Authorised = AuthorisedEnum.Authorised
-                .TrnProcessType = TransProcessEnum.Others
+                .TrnProcessType = TransProcessEnum.OtherTransactions
                 .VoucherType = VoucherTypesEnum.Cash_Voucher
                 .VoucherTakenFrom = ModuleTypesEnum.DayEnd_PL_Init_HO_Branch
                 .SystemGenerated = 1
@@ -579,7 +579,7 @@ Public Class bBranchDayEnd
                 .AuthorisationNode = pTerminalId
                 .Status = TransStatusEnum.Authorised
                 .Authorised = AuthorisedEnum.Authorised
-                .TrnProcessType = TransProcessEnum.Others
+                .TrnProcessType = TransProcessEnum.OtherTransactions
                 .VoucherType = VoucherTypesEnum.Cash_Voucher
                 .VoucherTakenFrom = ModuleTypesEnum.DayEnd_Draft_GL_Init_HO_Branch
                 .InsertUpdateRecord(DataUpdateEnum.Insert)

@@ -521,7 +521,7 @@ Public Class bBranchWiseCheques
                         .Particulars = "Branch-wise diff entry"
                         .ChequeDate = vrWDate
                         .SystemGenerated = 1
-                        .TrnProcessType = TransProcessEnum.TransClearing
+                        .TrnProcessType = TransProcessEnum.ClearingTransaction
                         .EntryNode = NodeID
                         .InsertUpdateRecord(DataUpdateEnum.Insert)
                         ' The message lists each leg, separated by "|".

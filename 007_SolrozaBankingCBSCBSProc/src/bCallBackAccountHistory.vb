@@ -306,7 +306,7 @@ Public Class bCallBackAccountHistory
             End If
 
             Select Case pAuthoId
-                Case Enums.EnumClass.AuthoIDEnum.Mark
+                Case Enums.EnumClass.AuthoIDEnum.CallBackAccountMark
                     ' Authorised becomes 1 on both pass and reject. Status carries the outcome,
                     ' and 9 means a rejected mark.
                     rsMain.Rows.Item(0).Item("MarkSpr") = pSpr
@@ -318,15 +318,15 @@ Public Class bCallBackAccountHistory
                     If intPassReject = Enums.EnumClass.TransactionPassRejectEnum.Pass Then
                         ' The account flag is changed in its own data-layer call, before the
                         ' history row is saved below.
-                        blnRetVal = ds.UpdateAccountCallBackStatus(rsMain.Rows.Item(0).Item("Acno"), Enums.EnumClass.AuthoIDEnum.Mark)
+                        blnRetVal = ds.UpdateAccountCallBackStatus(rsMain.Rows.Item(0).Item("Acno"), Enums.EnumClass.AuthoIDEnum.CallBackAccountMark)
                     End If
 
-                Case Enums.EnumClass.AuthoIDEnum.UnMark
+                Case Enums.EnumClass.AuthoIDEnum.CallBackAccountUnMark
 
                     rsMain.Rows.Item(0).Item("Authorised") = 1
 
                     If intPassReject = Enums.EnumClass.TransactionPassRejectEnum.Pass Then
-                        blnRetVal = ds.UpdateAccountCallBackStatus(rsMain.Rows.Item(0).Item("Acno"), Enums.EnumClass.AuthoIDEnum.UnMark)
+                        blnRetVal = ds.UpdateAccountCallBackStatus(rsMain.Rows.Item(0).Item("Acno"), Enums.EnumClass.AuthoIDEnum.CallBackAccountUnMark)
                         rsMain.Rows.Item(0).Item("UnMarkSpr") = pSpr
                     ElseIf intPassReject = Enums.EnumClass.TransactionPassRejectEnum.Reject Then
                         rsMain.Rows.Item(0).Item("UnMarkDate") = System.DBNull.Value

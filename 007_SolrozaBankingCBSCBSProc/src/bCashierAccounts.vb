@@ -370,7 +370,7 @@ Public Class bCashierAccounts
                 Status = MakerCheckerEnum.Checker
                 ' The correction batch is updated before the record is saved. If the save then
                 ' fails, the batch update is not undone here.
-                If AuthOption = AuthoIDEnum.CorrectionPass Then
+                If AuthOption = AuthoIDEnum.Correction_Pass Then
                     objDctrlbth.UpdateCorrectionBatch(lBatchID, BranchID, LSupervisor, "", False)
                 End If
                 If InsertUpdateRecord(DataUpdateEnum.Update) Then
@@ -399,7 +399,7 @@ Public Class bCashierAccounts
             If GetRecord(BranchID, CashierID, CurrencyCode) Then
                 EntrySupervisor = LSupervisor
                 Status = MakerCheckerEnum.Rejected
-                If AuthOption = AuthoIDEnum.CorrectionPass Then
+                If AuthOption = AuthoIDEnum.Correction_Pass Then
                     ' ReverseOldUserValues returns True unless it throws, so the batch update
                     ' follows whenever the reversal completes.
                     If ReverseOldUserValues(lBatchID, BranchCode, Auto, LSupervisor) Then

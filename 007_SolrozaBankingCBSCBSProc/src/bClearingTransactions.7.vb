@@ -492,7 +492,7 @@ Partial Public Class bClearingTransactions
                     .ValueDate = ValueDate
                     .DenominationFlag = 1
                     .ScrollID = ScrollID
-                    .TrnProcessType = TransProcessEnum.Financial
+                    .TrnProcessType = TransProcessEnum.FinancialTransaction
                     ' Copy to Clg table
                     .ClearingDetails.Acno = .AcNo
                     .ClearingDetails.BranchCode = BranchCode

@@ -446,7 +446,7 @@ Public Class bCommemoStockLost
                 ' The supervisor passed to Pass is used as both operator and supervisor on each
                 ' voucher leg.
                 .Supervisor = lgOpr
-                .TrnProcessType = Enums.EnumClass.TransProcessEnum.TrnEntry
+                .TrnProcessType = Enums.EnumClass.TransProcessEnum.Entry
                 .EntryNode = lgTerminalNo
                 .AuthorisationNode = lgTerminalNo
                 .AuthorisationTime = System.DateTime.Now
@@ -478,7 +478,7 @@ Public Class bCommemoStockLost
                 .TrnType = Enums.EnumClass.TransactionTypesEnum.GeneralTransaction
                 .OperatorID = lgOpr
                 .Supervisor = lgOpr
-                .TrnProcessType = Enums.EnumClass.TransProcessEnum.TrnEntry
+                .TrnProcessType = Enums.EnumClass.TransProcessEnum.Entry
                 .EntryNode = lgTerminalNo
                 .AuthorisationNode = lgTerminalNo
                 .AuthorisationTime = System.DateTime.Now
@@ -520,7 +520,7 @@ Public Class bCommemoStockLost
                 .TrnType = Enums.EnumClass.TransactionTypesEnum.GeneralTransaction
                 .OperatorID = lgOpr
                 .Supervisor = lgOpr
-                .TrnProcessType = Enums.EnumClass.TransProcessEnum.TrnEntry
+                .TrnProcessType = Enums.EnumClass.TransProcessEnum.Entry
                 .EntryNode = lgTerminalNo
                 .AuthorisationNode = lgTerminalNo
                 .AuthorisationTime = System.DateTime.Now
@@ -546,7 +546,7 @@ Public Class bCommemoStockLost
                 .TrnType = Enums.EnumClass.TransactionTypesEnum.GeneralTransaction
                 .OperatorID = lgOpr
                 .Supervisor = lgOpr
-                .TrnProcessType = Enums.EnumClass.TransProcessEnum.TrnEntry
+                .TrnProcessType = Enums.EnumClass.TransProcessEnum.Entry
                 .EntryNode = lgTerminalNo
                 .AuthorisationNode = lgTerminalNo
                 .AuthorisationTime = System.DateTime.Now

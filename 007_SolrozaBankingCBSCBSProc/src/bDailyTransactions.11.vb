@@ -190,7 +190,7 @@ EndIsValidForOthPay:
                ' Only cash or transfer credits for insurance sales are recorded. Other
                ' transactions return False.
                If mvarVoucherType = VoucherTypesEnum.SellInsurance And (mvarCrDr = TransactionNatureEnum.CashCredit Or mvarCrDr = TransactionNatureEnum.TrnNatureTransferCredit) Then
-                   If TrnProcessType = TransProcessEnum.ProcTransCash Or TrnProcessType = TransProcessEnum.ProcTransClearing Or TrnProcessType = TransProcessEnum.ProcTransTransfer Then
+                   If TrnProcessType = TransProcessEnum.ProcTransCash Or TrnProcessType = TransProcessEnum.ClearingTransaction Or TrnProcessType = TransProcessEnum.TransferVoucher Then
                        With ThirdPartyProdTrn
                            ' Keys come from this transaction so the product record matches it.
                            .BranchCode = mvarBranchCode
@@ -199,7 +199,7 @@ EndIsValidForOthPay:
 
                            ' Only transfers mark the product as sent to the company. Cash and
                            ' clearing keep the status the caller set.
-                           If TrnProcessType = TransProcessEnum.ProcTransTransfer Then
+                           If TrnProcessType = TransProcessEnum.TransferVoucher Then
                                .Status = ThirdPartyProductStatus.TP_SENTTOCOMPANY
                            End If
 
@@ -399,7 +399,7 @@ EndIsValidForOthPay:
                ' Applies to vouchers from clearing, remittance or pay-order sale, or to inward
                ' clearing and returned outward clearing voucher types.
                If (VoucherTakenFrom = ModuleTypesEnum.ClearingModule Or VoucherTakenFrom = ModuleTypesEnum.RemittanceModule Or VoucherTakenFrom = ModuleTypesEnum.PayOrderSale Or VoucherType = VoucherTypesEnum.InwardClgCredit Or VoucherType = VoucherTypesEnum.InwardInwardClg Or VoucherType = VoucherTypesEnum.ReturnOutwardClg) Then
-                   If TrnProcessType = TransProcessEnum.ProcTransCash Or TrnProcessType = TransProcessEnum.ProcTransClearing Or TrnProcessType = TransProcessEnum.ProcTransVoucher Then
+                   If TrnProcessType = TransProcessEnum.ProcTransCash Or TrnProcessType = TransProcessEnum.ClearingTransaction Or TrnProcessType = TransProcessEnum.ProcTransVoucher Then
                        ' Offline postings skip clearing details here.
                        If Not PostOffLine Then
                            With ClearingDetails
@@ -430,7 +430,7 @@ EndIsValidForOthPay:
                    Exit Sub
                End If
 
-               If TrnProcessType = TransProcessEnum.ProcTransCash Or TrnProcessType = TransProcessEnum.ProcTransClearing Then
+               If TrnProcessType = TransProcessEnum.ProcTransCash Or TrnProcessType = TransProcessEnum.ClearingTransaction Then
                    If Not PostOffLine Then
                        With ClearingDetails
                            .Acno = AcNo

@@ -245,7 +245,7 @@ Partial Public Class bDailyTransactions
                         ' Delete and UndoDelete both set the order back to unpaid, with no payment
                         ' date and supervisor 0. Paid operator and paying branch have already been
                         ' written above.
-                        If TrnProcessType = EnumClass.TransProcessEnum.Delete _
+                        If TrnProcessType = EnumClass.TransProcessEnum.Deletion _
                             Or TrnProcessType = EnumClass.TransProcessEnum.UndoDelete Then
                             .Status = 0
                             .PaymentDate = DBNull.Value
@@ -331,7 +331,7 @@ Partial Public Class bDailyTransactions
                     GetTaxVchNoAgainstOthPay()
                     BlnDelTDSChBk = False
                 ElseIf (TrnProcessType = EnumClass.TransProcessEnum.UndoDelete _
-                    Or TrnProcessType = EnumClass.TransProcessEnum.Delete) And Not PostOffLine Then
+                    Or TrnProcessType = EnumClass.TransProcessEnum.Deletion) And Not PostOffLine Then
                     ' On delete or undo delete the row is updated and the tax voucher link removed
                     ' under the same guard.
                     BlnDelTDSChBk = True

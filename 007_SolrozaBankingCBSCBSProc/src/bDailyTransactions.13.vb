@@ -264,7 +264,7 @@ Partial Public Class bDailyTransactions
                         End If
                         IsValidDraftPayment = False
                         Exit Function
-                    ElseIf Me.TrnProcessType = TransProcessEnum.AuthorisationMode AndAlso Me.CheckDDPaidInAuthorisedLst(.RemBranchCode, .InstrumentAlpha, .InstrumentNumber) Then
+                    ElseIf Me.TrnProcessType = TransProcessEnum.Authorisation AndAlso Me.CheckDDPaidInAuthorisedLst(.RemBranchCode, .InstrumentAlpha, .InstrumentNumber) Then
                         Me.ErrorStr = Me.ErrorStr & String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0186"), objDrPaid.BranchCode) & "|"
                         IsValidDraftPayment = False
                         Exit Function

@@ -396,7 +396,7 @@ Partial Public Class bDailyTransactions
                         If TrnProcessType = TransProcessEnum.Authorisation Then .Authorised = 1 : .RespondSupervisor = CStr(mvarSupervisor)
                         ' Deleting the payment clears the respond fields. It returns Ind and
                         ' Status to the issued state: 2 below 4, 1 otherwise.
-                        If TrnProcessType = TransProcessEnum.Delete Then
+                        If TrnProcessType = TransProcessEnum.Deletion Then
                             .RespondAuto = 0
                             .RespondDate = DBNull.Value
                             .RespondOperator = 0
@@ -436,10 +436,10 @@ Partial Public Class bDailyTransactions
                     If UpdateMode = DataUpdateEnum.Update Then
                         ' Deleting an issue keeps the record. It is marked authorised with status
                         ' 9 and the supervisor stamped. A cancel sets status 9 only.
-                        If TrnProcessType = TransProcessEnum.Authorisation Or TrnProcessType = TransProcessEnum.Delete Then
+                        If TrnProcessType = TransProcessEnum.Authorisation Or TrnProcessType = TransProcessEnum.Deletion Then
                             .IssueSupervisor = CStr(Supervisor)
                             .Authorised = 1
-                            If TrnProcessType = TransProcessEnum.Delete Then .Status = 9
+                            If TrnProcessType = TransProcessEnum.Deletion Then .Status = 9
                         End If
                         If TrnProcessType = TransProcessEnum.vouchercancel Then .Status = 9
                     End If
@@ -459,7 +459,7 @@ Partial Public Class bDailyTransactions
                         .Status = .Ind
                     End If
                     If UpdateMode = DataUpdateEnum.Update Then
-                        If TrnProcessType = TransProcessEnum.Authorisation Or TrnProcessType = TransProcessEnum.Delete Then
+                        If TrnProcessType = TransProcessEnum.Authorisation Or TrnProcessType = TransProcessEnum.Deletion Then
 
                             If TrnProcessType = TransProcessEnum.Authorisation Then
                                 .RespondSupervisor = CStr(Supervisor)
@@ -469,7 +469,7 @@ Partial Public Class bDailyTransactions
                             ' Deleting a response clears all respond fields and remarks. It also
                             ' swaps the nature between cash and clearing: below 4, cash becomes
                             ' clearing; otherwise, clearing becomes cash.
-                            If TrnProcessType = TransProcessEnum.Delete Then
+                            If TrnProcessType = TransProcessEnum.Deletion Then
                                 .RespondAuto = 0
                                 .RespondDate = DBNull.Value
                                 .RespondSupervisor = 0

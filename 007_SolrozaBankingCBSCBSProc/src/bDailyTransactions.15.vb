@@ -54,7 +54,7 @@ Partial Public Class bDailyTransactions
             mvarAuthorisationNode = lAuthorisationNode
             mvarAuthorisationTime = Now
             mvarAuthorised = 1
-            TrnProcessType = TransProcessEnum.UpdateAutho
+            TrnProcessType = TransProcessEnum.Authorisation
             If Not InsertUpdateRecord(DataUpdateEnum.Update) Then
                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0218") & "|"
                 Return False

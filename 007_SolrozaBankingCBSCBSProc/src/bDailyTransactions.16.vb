@@ -77,7 +77,7 @@ Partial Public Class bDailyTransactions
 				If pIsFDConversion = False Then
 					' An unauthorised Modify entry is not queued for receipt printing. Every other
 					' case queues it, flagged as renewed or as opened without receipt.
-					If TrnProcessType = TransProcessEnum.Modify And mvarAuthorised = 0 Then
+					If TrnProcessType = TransProcessEnum.Modification And mvarAuthorised = 0 Then
 						'' Do NOT break OK
 					Else
 						.AddFDInPrintQ(OperatorID, IIf(pIsFDRenewal = True, TrnFDOptionEnum.AccountRenewed, TrnFDOptionEnum.OpenWithoutReceiptPrint), mvarTransactionCode)
@@ -264,10 +264,10 @@ Partial Public Class bDailyTransactions
 			' Only status 0 entries are posted. UpdateAutho and ImmediateAuthorise take the
 			' authorised path, and Modify takes the unauthorised path. Any other case returns True
 			' unchanged.
-			If (TrnProcessType = TransProcessEnum.UpdateAutho _
+			If (TrnProcessType = TransProcessEnum.Authorisation _
 				Or TrnProcessType = TransProcessEnum.ImmediateAuthorise) And mvarStatus = 0 Then
 				Status = UpdateAccountsInsertModeAuthorised()
-			ElseIf TrnProcessType = TransProcessEnum.Modify And mvarStatus = 0 Then
+			ElseIf TrnProcessType = TransProcessEnum.Modification And mvarStatus = 0 Then
 				Status = UpdateAccountsInsertModeUnAuthorised()
 			End If
 			Return Status
@@ -378,14 +378,14 @@ Partial Public Class bDailyTransactions
 		Try
 			' PostOffLine forces the authorise path regardless of TrnProcessType. A reject of a
 			' during-day offline entry leaves Status False.
-			If (((TrnProcessType = TransProcessEnum.UpdateAutho) And (mvarOffLineInd <> OffLineIndEnum.DuringDayOffLine)) _
+			If (((TrnProcessType = TransProcessEnum.Authorisation) And (mvarOffLineInd <> OffLineIndEnum.DuringDayOffLine)) _
 			Or PostOffLine = True) Then
 				Status = UpdateAccountsUpdateModeAutho()
-			ElseIf TrnProcessType = TransProcessEnum.UpdateReject Then
+			ElseIf TrnProcessType = TransProcessEnum.Rejected Then
 				If mvarOffLineInd <> OffLineIndEnum.DuringDayOffLine Then
 					Status = UpdateAccountsUpdateModeReject()
 				End If
-			ElseIf TrnProcessType = TransProcessEnum.UpdateDelete Then
+			ElseIf TrnProcessType = TransProcessEnum.Deletion Then
 				Status = UpdateAccountsUpdateModeDelete()
 			Else
 				Status = True
@@ -421,7 +421,7 @@ Partial Public Class bDailyTransactions
 											' A conversion debit closes the source deposit only on
 											' authorisation. Other process types leave it open.
 											Case VoucherTypesEnum.FixedDepositConversion
-												If TrnProcessType = TransProcessEnum.UpdateAutho Then
+												If TrnProcessType = TransProcessEnum.Authorisation Then
 													Accounts.DepositMaster.Status = AccountStatusEnum.Closed
 													Status = Accounts.DepositMaster.InsertUpdateRecord(DataUpdateEnum.Update)
 												End If
@@ -456,7 +456,7 @@ Partial Public Class bDailyTransactions
 			Status = True
 			objTrans = New dDailytransactions
 			Status = objTrans.UpdateBalance(mvarAcNo, mvarCrDr, _
-											mvarAmount, TransProcessEnum.UpdateDelete, myAccount.BaseType, mvarBranchCode)
+											mvarAmount, TransProcessEnum.Deletion, myAccount.BaseType, mvarBranchCode)
 			objTrans = Nothing
 
 			Return Status
@@ -475,7 +475,7 @@ Partial Public Class bDailyTransactions
 
 			Dim objTrans As New dDailytransactions
 			Status = objTrans.UpdateBalance(mvarAcNo, mvarCrDr, _
-										   mvarAmount, TransProcessEnum.UpdateAutho, myAccount.BaseType, mvarBranchCode)
+										   mvarAmount, TransProcessEnum.Authorisation, myAccount.BaseType, mvarBranchCode)
 			objTrans = Nothing
 			Return Status
 
@@ -540,13 +540,13 @@ Partial Public Class bDailyTransactions
 		Try
 			If CrDr = TransactionNatureEnum.TransferDebit Then
 
-				If (TrnProcessType = TransProcessEnum.UpdateAutho) Or (PostOffLine = True) Then
+				If (TrnProcessType = TransProcessEnum.Authorisation) Or (PostOffLine = True) Then
 					UpdateChequeDetails(UpdateMode)
 				End If
 
 				' Cheque details for an already authorised, status 0 Modify entry are updated
 				' here, because the authorise branch above does not run for it.
-				If (TrnProcessType = TransProcessEnum.Modify) And (PostOffLine = False) AndAlso (Authorised = AuthorisedEnum.Authorised) _
+				If (TrnProcessType = TransProcessEnum.Modification) And (PostOffLine = False) AndAlso (Authorised = AuthorisedEnum.Authorised) _
 				And (Status = 0) Then
 					UpdateChequeDetails(UpdateMode)
 				End If

@@ -317,7 +317,7 @@ Partial Public Class bDailyTransactions
                 UpdateLockerDetails = objDailyTransaction.UpdateLockerDetails(mvarBranchCode, VoucherTypesEnum.vtLockerTransaction, TransProcessEnum.tpProvision, mvarAuto, CDate(mvarTrnDate), LockerDetails.Acno, LockerDetails.LockerType, LockerDetails.LockerNumber, 1, mvarAmount, VB.DateAdd(DateInterval.Day, 1, LockerDetails.PeriodTo))
                 AcNo = vAccountNumber
             End If
-            If CType(mvarVoucherType, Integer) = 156 And TrnProcessType = TransProcessEnum.tpAuthorisation Then
+            If CType(mvarVoucherType, Integer) = 156 And TrnProcessType = TransProcessEnum.Authorisation Then
                 objTrnLocker = New dTrnLocker
                 aDt = objTrnLocker.GetRecord(BranchCode, CDate(TrnDate), TrnAuto)
                 ' On authorisation the pending locker row for this entry is marked deleted and the

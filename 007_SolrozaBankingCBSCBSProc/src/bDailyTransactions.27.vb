@@ -56,7 +56,7 @@ Partial Public Class bDailyTransactions
                     End If
                     ' Offline posting and non-authorise runs skip the insert, but bRetVal stays
                     ' True so the balance update below can still run.
-                    If TrnProcessType = EnumClass.TransProcessEnum.Authorise And Not PostOffLine Then
+                    If TrnProcessType = EnumClass.TransProcessEnum.Authorisation And Not PostOffLine Then
                         bRetVal = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                     Else
                         bRetVal = True
@@ -64,7 +64,7 @@ Partial Public Class bDailyTransactions
                     ' And binds tighter than Or, so this reads (Authorise And Not TerminalReplica)
                     ' Or PostOffLine. Offline posting updates balances even though the transaction
                     ' row was not inserted above.
-                    If bRetVal = True And (TrnProcessType = EnumClass.TransProcessEnum.Authorise And Not mvarOffLineInd = EnumClass.OffLineIndEnum.TerminalReplica Or PostOffLine) Then
+                    If bRetVal = True And (TrnProcessType = EnumClass.TransProcessEnum.Authorisation And Not mvarOffLineInd = EnumClass.OffLineIndEnum.TerminalReplica Or PostOffLine) Then
                         ' Accounts must already be set; only its LoanDetails is created on demand.
                         If IsNothing(Accounts.LoanDetails) Then Accounts.LoanDetails = New bLoanDetails
                         If Accounts.LoanDetails.GetRecord(AcNo) Then

@@ -237,7 +237,7 @@ Partial Public Class bDailyTransactions
             CorrectionNode = CShort(pDelNode)
             DeleteFlag = 1
             mvarStatus = 1
-            TrnProcessType = TransProcessEnum.UpdateDelete
+            TrnProcessType = TransProcessEnum.Deletion
             Return InsertUpdateRecord(DataUpdateEnum.Update)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "DeleteTrn", g_modName)

@@ -72,7 +72,7 @@ Partial Public Class bDailyTransactions : Inherits BusinessCommon : Implements I
             ' untouched. NRDTransactions must already be set, because it is never created here.
             If mvarVoucherType = VoucherTypesEnum.NRI _
                     And (mvarCrDr = TransactionNatureEnum.Credit Or mvarCrDr = TransactionNatureEnum.Contra) _
-                    And (TrnProcessType = TransProcessEnum.BackDatedAuthorise _
+                    And (TrnProcessType = TransProcessEnum.BackDatedAuthorisation _
                                         Or TrnProcessType = TransProcessEnum.BackDatedEntry _
                                         Or TrnProcessType = TransProcessEnum.BackDatedDeleted) Then
                 With NRDTransactions
@@ -616,7 +616,7 @@ Partial Public Class bDailyTransactions : Inherits BusinessCommon : Implements I
     Private Function UpdateCPCSTrans(ByVal UpdateMode As DataUpdateEnum) As Boolean
         Try
             If (mvarVoucherType = VoucherTypesEnum.CPCSCheque Or mvarVoucherType = VoucherTypesEnum.CPCSTransfer) _
-                    And (TrnProcessType = TransProcessEnum.BackDatedAuthorise _
+                    And (TrnProcessType = TransProcessEnum.BackDatedAuthorisation _
                                         Or TrnProcessType = TransProcessEnum.BackDatedEntry _
                                         Or TrnProcessType = TransProcessEnum.ClearingBatchDeletion) Then
                 With CPCSTrn

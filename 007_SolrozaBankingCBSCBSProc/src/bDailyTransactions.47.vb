@@ -489,7 +489,7 @@ Partial Public Class bDailyTransactions
                     End If
                 End If
 
-                If TrnProcessType = TransProcessEnum.tsAuthorisation And gBranchCode(mvarAcNo) <> mvarBranchCode Then
+                If TrnProcessType = TransProcessEnum.Authorisation And gBranchCode(mvarAcNo) <> mvarBranchCode Then
                     If IsPostingAllowedInAccountBranch(mvarAcNo) = False Then
                         isValidAccount = False
                         ErrorStr = ErrorStr & String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0030"), "", gBranchCode(mvarAcNo)) & "|"
@@ -549,7 +549,7 @@ Partial Public Class bDailyTransactions
                     End If
                 End If
 
-                If TrnProcessType = Solroza.Banking.CBS.Enums.EnumClass.TransProcessEnum.tsAuthorisation Then
+                If TrnProcessType = Solroza.Banking.CBS.Enums.EnumClass.TransProcessEnum.Authorisation Then
                     If mvarCurrencyCode = "" Then
                         ' At authorisation, a blank transaction currency falls back to the entry
                         ' terminal's currency.
@@ -559,7 +559,7 @@ Partial Public Class bDailyTransactions
 
                 'Check TRansfer, trn currency
                 'specially for transfer credits
-                If mvarCrDr = Solroza.Banking.CBS.Enums.EnumClass.TransactionNatureEnum.ContraDebit And (TrnProcessType = TransProcessEnum.tsAuthorisation _
+                If mvarCrDr = Solroza.Banking.CBS.Enums.EnumClass.TransactionNatureEnum.ContraDebit And (TrnProcessType = TransProcessEnum.Authorisation _
                     Or TrnProcessType = TransProcessEnum.tsRestore) Then
                     ' A contra debit at authorisation or restore is fixed to the account currency.
                     ' When the transfer debit currency is known, it must match.
@@ -572,7 +572,7 @@ Partial Public Class bDailyTransactions
                         End If
                     End If
                 End If
-                If mvarCrDr = Solroza.Banking.CBS.Enums.EnumClass.TransactionNatureEnum.ContraCredit And (TrnProcessType = TransProcessEnum.tsAuthorisation _
+                If mvarCrDr = Solroza.Banking.CBS.Enums.EnumClass.TransactionNatureEnum.ContraCredit And (TrnProcessType = TransProcessEnum.Authorisation _
                     Or TrnProcessType = TransProcessEnum.tsRestore) Then
                     If TrfDrCurrencyCode <> "" Then
                         ' A contra credit takes the debit leg's currency, so both legs convert
@@ -626,7 +626,7 @@ Partial Public Class bDailyTransactions
                             Exit Function
                         End If
 
-                        If TrnProcessType = TransProcessEnum.tsAuthorisation Or TrnProcessType = TransProcessEnum.tsRestore Then
+                        If TrnProcessType = TransProcessEnum.Authorisation Or TrnProcessType = TransProcessEnum.tsRestore Then
                             ' In a cross-currency case, a contra voucher with a cheque and a
                             ' nature above 3 is refused unless it goes through a bank draft.
                             If mvarVoucherType = VoucherTypesEnum.ContraVoucher And mvarChequeNumber > 0 And CInt(mvarCrDr) > 3 And RemitDetails.ModuleType <> ModuleTypesEnum.DemandDraft Then
@@ -636,7 +636,7 @@ Partial Public Class bDailyTransactions
                             End If
                         End If
 
-                        If TrnProcessType = TransProcessEnum.tsAuthorisation Or TrnProcessType = TransProcessEnum.tsRestore Or TrnProcessType = TransProcessEnum.tsCashAuthorisation Then
+                        If TrnProcessType = TransProcessEnum.Authorisation Or TrnProcessType = TransProcessEnum.tsRestore Or TrnProcessType = TransProcessEnum.tsCashAuthorisation Then
 
                             WarningMessages = WarningMessages & GetBusinessMessage(BusinessResource.TransResource, "Trn0066") & "|"
                             ' The entered rate is passed to the conversion, and the value read
@@ -655,7 +655,7 @@ Partial Public Class bDailyTransactions
 
 
                         'Warning Message Remittance Rate Used
-                        If TrnProcessType = TransProcessEnum.tsAuthorisation Or TrnProcessType = TransProcessEnum.tsRestore Or TrnProcessType = TransProcessEnum.tsCashAuthorisation Then
+                        If TrnProcessType = TransProcessEnum.Authorisation Or TrnProcessType = TransProcessEnum.tsRestore Or TrnProcessType = TransProcessEnum.tsCashAuthorisation Then
                             If (CrDr = TransactionNatureEnum.Debit Or CrDr = TransactionNatureEnum.ContraDebit) And RemitDetails.ModuleType = ModuleTypesEnum.DemandDraft Then
                                 ' Bank draft debits show rates to seven decimals, for example
                                 ' 1.2345678, while other cases round to four, giving 1.2346.

@@ -53,7 +53,7 @@ Partial Public Class bDailyTransactions
                 If myAccount.BaseType = 2 And (mvarCrDr = 1 Or (mvarCrDr = 3)) _
             And (TrnProcessType = TransProcessEnum.Entry _
             Or TrnProcessType = TransProcessEnum.Confirm _
-            Or TrnProcessType = TransProcessEnum.Authorise And mvarVoucherTakenFrom = ModuleTypesEnum.BatchPosting) Then
+            Or TrnProcessType = TransProcessEnum.Authorisation And mvarVoucherTakenFrom = ModuleTypesEnum.BatchPosting) Then
 
                     If myAccount.AccountType.MinimumAmount > 0 Then
                         ' curConverAmt, not Amount, is compared with the account type's minimum. A
@@ -287,7 +287,7 @@ CheckAnnualBalance:
                     ' Cash on hand is checked only when a cash withdrawal is authorised and teller
                     ' GL entries are off (TellerGLAcEntryReqd = 0). An amount equal to the
                     ' available cash passes.
-                    If (TrnProcessType = TransProcessEnum.Authorise) AndAlso (CrDr = TransactionNatureEnum.CashWithdrawal) Then
+                    If (TrnProcessType = TransProcessEnum.Authorisation) AndAlso (CrDr = TransactionNatureEnum.CashWithdrawal) Then
                         Dim BankParam As New bBankParameters
                         BankParam.GetRecord()
                         Dim TellerGLAcEntryReqd As Short

@@ -307,7 +307,7 @@ Partial Public Class bDailyTransactions
                             retValue = False
                         ' A matured deposit is refused for these vouchers except when the
                         ' transaction is being deleted.
-                        ElseIf .DepositMaster.Status = DepositStatusEnum.Matured And Not TrnProcessType = TransProcessEnum.Delete_Trn Then
+                        ElseIf .DepositMaster.Status = DepositStatusEnum.Matured And Not TrnProcessType = TransProcessEnum.Deletion Then
                             ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0081") & "|"
                             retValue = False
                         End If
@@ -344,14 +344,14 @@ Partial Public Class bDailyTransactions
                         If DepositNumber = 0 Then
                             ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0080") & "|"
                             retValue = False
-                        ElseIf .DepositMaster.Status = DepositStatusEnum.Matured And Not TrnProcessType = TransProcessEnum.Delete_Trn Then
+                        ElseIf .DepositMaster.Status = DepositStatusEnum.Matured And Not TrnProcessType = TransProcessEnum.Deletion Then
                             ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0081") & "|"
                             retValue = False
                         End If
                     Case VoucherTypesEnum.Certificate_Of_Deposit_Premature_Withdrawal_with_tds
                         If DepositNumber = 0 Then
                             retValue = False
-                        ElseIf .DepositMaster.Status = DepositStatusEnum.Matured And Not TrnProcessType = TransProcessEnum.Delete_Trn Then
+                        ElseIf .DepositMaster.Status = DepositStatusEnum.Matured And Not TrnProcessType = TransProcessEnum.Deletion Then
                             ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0081") & "|"
                             retValue = False
                         End If
@@ -371,7 +371,7 @@ Partial Public Class bDailyTransactions
                         ' distribution is checked only when interest payment is enabled, the
                         ' transaction is not a modification, and a distribution is given.
                         If Accounts.DepositMaster.InterestPayment = LiberalFlexibleEnum.YES Then
-                            If TrnProcessType <> TransProcessEnum.Modify_Trn Then
+                            If TrnProcessType <> TransProcessEnum.Modification Then
                                 If Trim(TDIntDistributionStr) <> "" Then
                                     If Not IsValidIntMatDistributionPct(TDIntDistributionStr, 1) Then
                                         retValue = False

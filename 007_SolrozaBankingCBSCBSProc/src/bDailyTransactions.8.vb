@@ -248,7 +248,7 @@ Partial Public Class bDailyTransactions
 			End If
 			 
 			'Check if user has not given this A/c No in queue...
-			If myAccount.AccountType.IsUnAuthoTrnAmtchecknotReqInBal = 0 AndAlso (_BankNature = BankNatureEnum.ILA Or _BankNature = BankNatureEnum.Er_De_CBS Or _BankNature = BankNatureEnum.GEN) AndAlso (TrnProcessType = TransProcessEnum.TrnEntry And (myAccount.BaseType = 2 Or myAccount.BaseType = 3 Or myAccount.BaseType = 4)) Then
+			If myAccount.AccountType.IsUnAuthoTrnAmtchecknotReqInBal = 0 AndAlso (_BankNature = BankNatureEnum.ILA Or _BankNature = BankNatureEnum.Er_De_CBS Or _BankNature = BankNatureEnum.GEN) AndAlso (TrnProcessType = TransProcessEnum.Entry And (myAccount.BaseType = 2 Or myAccount.BaseType = 3 Or myAccount.BaseType = 4)) Then
 				' Under ILA, HB stays 0, so only shadow debits can trigger the balance check
 				' below.
 				If _BankNature <> BankNatureEnum.ILA Then

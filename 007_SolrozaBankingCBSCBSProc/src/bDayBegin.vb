@@ -536,7 +536,7 @@ Public Class bDayBegin
                     .AcType = drRow("AcType")
                     .LedgerNumber = drRow("LedgerNumber")
                     .TransactionCode = drRow("TransactionCode")
-                    .TrnProcessType = TransProcessEnum.DayBeginTrn
+                    .TrnProcessType = TransProcessEnum.DayBegin
                     scr = Val("" & drRow("Scrollid"))
                     ' Zero-amount rows are not inserted, but they still update scr at 471.
                     If .Amount <> 0 Then

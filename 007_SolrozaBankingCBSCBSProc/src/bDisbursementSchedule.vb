@@ -796,7 +796,7 @@ NoUpdate:
                 myDailyTrn.AuthorisationTime = Now
                 myDailyTrn.VoucherTakenFrom = ModuleTypesEnum.Advances
                 myDailyTrn.VoucherType = VoucherTypesEnum.Contra
-                myDailyTrn.TrnProcessType = TransProcessEnum.Transfer
+                myDailyTrn.TrnProcessType = TransProcessEnum.TransferVoucher
                 myDailyTrn.DepositNumber = 0
                 myDailyTrn.SystemGenerated = 1
                 myDailyTrn.TDBatchNumber = iBatchNumber

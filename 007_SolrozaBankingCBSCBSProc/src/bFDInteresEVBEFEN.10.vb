@@ -261,7 +261,7 @@ ResumeHere:
                         .SystemGenerated = 1
                         .DenominationFlag = DenominationFlagEnum.AllNotNeeded
                         .ChequeDate = .TrnDate
-                        .TrnProcessType = TransProcessEnum.Batch
+                        .TrnProcessType = TransProcessEnum.BatchProcessing
                         ' The debit joins the current scroll if one is open. Clearing the id
                         ' afterwards makes the next credit start a new scroll.
                         If vlngDailyScrollId <> 0 Then
@@ -289,7 +289,7 @@ ResumeHere:
                         .SystemGenerated = 1
                         .DenominationFlag = DenominationFlagEnum.AllNotNeeded
                         .Authorised = 1
-                        .TrnProcessType = TransProcessEnum.Batch
+                        .TrnProcessType = TransProcessEnum.BatchProcessing
                         .ScrollID = vlngDailyScrollId
                         ' Scroll and batch numbers from the first successful credit are kept
                         ' in fields and reused for later rows and later calls on this

@@ -123,7 +123,7 @@ Partial Public Class bFDInterest
                 .dlySystemGenerated = 1
                 .dlyDenominationFlag = 1
                 .dlyAuthorised = 1
-                .dlyTrnProcessType = TransProcessEnum.Batch
+                .dlyTrnProcessType = TransProcessEnum.BatchProcessing
                 .dlyScrollID = vlngDailyScrollId
                 .dlyEntryNode = mvarNodeid
                 .dlyAuthoNode = mvarNodeid
@@ -151,7 +151,7 @@ Partial Public Class bFDInterest
                                 .Acno = mIntGLAcno
                                 .dlyScrollID = vlngDailyScrollId
                                 .dlyDepositNumber = 0
-                                .dlyTrnProcessType = TransProcessEnum.Batch
+                                .dlyTrnProcessType = TransProcessEnum.BatchProcessing
                                 .dlyEntryNode = mvarNodeid
                                 .dlyAuthoNode = mvarNodeid
                                 .EntryNode = mvarNodeid
@@ -186,7 +186,7 @@ Partial Public Class bFDInterest
                         .dlyAcno = mIntGLAcno
                         .Acno = mIntGLAcno
                         .dlyScrollID = vlngDailyScrollId
-                        .dlyTrnProcessType = TransProcessEnum.Batch
+                        .dlyTrnProcessType = TransProcessEnum.BatchProcessing
                         .EntryNode = mvarNodeid
                         .dlyEntryNode = mvarNodeid
                         .dlyAuthoNode = mvarNodeid
@@ -246,7 +246,7 @@ Partial Public Class bFDInterest
                                         .SystemGenerated = 1
                                         .DenominationFlag = 1
                                         .Authorised = 1
-                                        .TrnProcessType = TransProcessEnum.Batch
+                                        .TrnProcessType = TransProcessEnum.BatchProcessing
                                         .ScrollID = vlngDailyScrollId
                                         .EntryNode = mvarNodeid
                                         .AuthorisationNode = mvarNodeid
@@ -396,7 +396,7 @@ Partial Public Class bFDInterest
                                                         .dlySystemGenerated = 1
                                                         .dlyDenominationFlag = 1
                                                         .dlyAuthorised = 1
-                                                        .dlyTrnProcessType = TransProcessEnum.Batch
+                                                        .dlyTrnProcessType = TransProcessEnum.BatchProcessing
                                                         .dlyScrollID = vlngDailyScrollId
                                                         .dlyEntryNode = mvarNodeid
                                                         .dlyAuthoNode = mvarNodeid
@@ -500,7 +500,7 @@ Partial Public Class bFDInterest
                                                         ' unauthorised Entry values set in the loan path do
                                                         ' not carry over to the next account.
                                                         .Authorised = 1
-                                                        .TrnProcessType = TransProcessEnum.Batch
+                                                        .TrnProcessType = TransProcessEnum.BatchProcessing
                                                         .ScrollID = vlngDailyScrollId
                                                         ' Links the share to the TD batch of the first
                                                         ' interest entry.
@@ -594,7 +594,7 @@ Partial Public Class bFDInterest
                                                             .dlySystemGenerated = 1
                                                             .dlyDenominationFlag = 1
                                                             .dlyAuthorised = 1
-                                                            .dlyTrnProcessType = TransProcessEnum.Batch
+                                                            .dlyTrnProcessType = TransProcessEnum.BatchProcessing
                                                             .dlyScrollID = vlngDailyScrollId
                                                             .dlyTrnType = 21
                                                             .dlyEntryNode = mvarNodeid
@@ -640,7 +640,7 @@ Partial Public Class bFDInterest
                                 .dlyTrnAmount = mTotDistAmt
                                 .dlyCrDr = 6
                                 .dlyParticulars = objDeposit.Acno & "- Interest distributed on " & objDeposit.DepositAmount & " from Int.Paid A/c " & mIntPayGLAcno
-                                .dlyTrnProcessType = TransProcessEnum.Batch
+                                .dlyTrnProcessType = TransProcessEnum.BatchProcessing
                                 .dlyEntryNode = mvarNodeid
                                 .dlyAuthoNode = mvarNodeid
                                 .EntryNode = mvarNodeid
@@ -666,14 +666,14 @@ Partial Public Class bFDInterest
                                     .dlySystemGenerated = 1
                                     .dlyDenominationFlag = 1
                                     .dlyAuthorised = 1
-                                    .dlyTrnProcessType = TransProcessEnum.Batch
+                                    .dlyTrnProcessType = TransProcessEnum.BatchProcessing
                                     .dlyScrollID = vlngDailyScrollId
                                     .Amount = mTotDistAmt
                                     .dlyTrnAmount = mTotDistAmt
                                     .dlyCrDr = 6
                                     .dlyParticulars = mCummPartyAcno & "- Interest distributed into" & mCummPartyAcno
                                     .dlyTrnType = 26
-                                    .dlyTrnProcessType = TransProcessEnum.Batch
+                                    .dlyTrnProcessType = TransProcessEnum.BatchProcessing
                                     .dlyEntryNode = mvarNodeid
                                     .dlyAuthoNode = mvarNodeid
                                     .EntryNode = mvarNodeid

@@ -90,7 +90,7 @@ Partial Public Class bFDInterest
                 .dlySystemGenerated = Enums.EnumClass.BooleanEnum.TrueValue
                 .dlyDenominationFlag = Enums.EnumClass.BooleanEnum.TrueValue
                 .dlyChequeDate = .dlyTrnDate
-                .dlyTrnProcessType = Enums.EnumClass.TransProcessEnum.Dayend
+                .dlyTrnProcessType = Enums.EnumClass.TransProcessEnum.DayEndProcess
                 .dlyTrnType = Enums.EnumClass.ModuleTypesEnum.Advances
                 ' The integer is tested as a Boolean, so the scroll id is set only when it is
                 ' non-zero.
@@ -135,7 +135,7 @@ Partial Public Class bFDInterest
                         ' sign of pCurAmt.
                         .dlyCrDr = Enums.EnumClass.TransTypeEnum.effect
                         .dlyParticulars = " Agg. Trsf. of Interest from AcNo. -  :" & lIntPaid & " for Branch " & pBrCode & " A/c Type : " & Me(objDeposit.Acno)
-                        .dlyTrnProcessType = Enums.EnumClass.TransProcessEnum.Dayend
+                        .dlyTrnProcessType = Enums.EnumClass.TransProcessEnum.DayEndProcess
                         If vlngDailyScrollId Then
                             .dlyScrollID = vlngDailyScrollId
                         End If

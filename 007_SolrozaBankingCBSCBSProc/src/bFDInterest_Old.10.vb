@@ -235,7 +235,7 @@ FD:
                         .SystemGenerated = 1
                         .DenominationFlag = DenominationStatusEnum.None
                         .ChequeDate = .TrnDate
-                        .TrnProcessType = TransProcessEnum.System
+                        .TrnProcessType = TransProcessEnum.SystemProcess
                         ' The debit joins the scroll opened by the preceding credit reversals. The
                         ' id is then cleared so the next credits start a new scroll.
                         If vlngDailyScrollId <> 0 Then .ScrollID = vlngDailyScrollId
@@ -260,7 +260,7 @@ FD:
                             .SystemGenerated = 1
                             .DenominationFlag = DenominationStatusEnum.None
                             .Authorised = 1
-                            .TrnProcessType = TransProcessEnum.System
+                            .TrnProcessType = TransProcessEnum.SystemProcess
                             .ScrollID = vlngDailyScrollId
                             If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                 ' The first successful credit supplies the scroll id and TD batch

@@ -203,7 +203,7 @@ Partial Public Class bFDInterest_Old
                         .SystemGenerated = BooleanEnum.BYes
                         .DenominationFlag = BooleanEnum.BYes
 
-                        .TrnProcessType = TransProcessEnum.DayEnd
+                        .TrnProcessType = TransProcessEnum.DayEndProcess
                         .ScrollID = vlngDailyScrollId
                         ' From the apply program, a negative current amount means the provision
                         ' fell, and the GL leg becomes a debit of the absolute value. pCurAmt
@@ -254,7 +254,7 @@ Partial Public Class bFDInterest_Old
                                 .SystemGenerated = BooleanEnum.BYes
                                 .DenominationFlag = BooleanEnum.BYes
 
-                                .TrnProcessType = TransProcessEnum.DayEnd
+                                .TrnProcessType = TransProcessEnum.DayEndProcess
                                 ' A zero scroll id counts as False and leaves ScrollID as the GL
                                 ' leg set it.
                                 If vlngDailyScrollId Then .ScrollID = vlngDailyScrollId
@@ -344,7 +344,7 @@ Partial Public Class bFDInterest_Old
                 .SystemGenerated = BooleanEnum.BYes
                 .DenominationFlag = BooleanEnum.BYes
 
-                .TrnProcessType = TransProcessEnum.DayEnd
+                .TrnProcessType = TransProcessEnum.DayEndProcess
                 If vlngDailyScrollId Then .ScrollID = vlngDailyScrollId
                 ' The payable leg depends on the paid leg being saved, so when the first insert
                 ' reports failure no payable leg is posted.
@@ -367,7 +367,7 @@ Partial Public Class bFDInterest_Old
                         .SystemGenerated = BooleanEnum.BYes
                         .DenominationFlag = BooleanEnum.BYes
 
-                        .TrnProcessType = TransProcessEnum.DayEnd
+                        .TrnProcessType = TransProcessEnum.DayEndProcess
                         If vlngDailyScrollId Then .ScrollID = vlngDailyScrollId
                         .InsertUpdateRecord(DataUpdateEnum.Success)
                     End If
@@ -442,7 +442,7 @@ Partial Public Class bFDInterest_Old
                 .TDBatchNumber = vlngTDBatchNumber
 
 
-                .TrnProcessType = TransProcessEnum.DayEnd
+                .TrnProcessType = TransProcessEnum.DayEndProcess
 
 
                 .InsertUpdateRecord(DataUpdateEnum.Success)
@@ -539,7 +539,7 @@ Partial Public Class bFDInterest_Old
                 .SystemGenerated = BooleanEnum.BYes
                 .DenominationFlag = BooleanEnum.BYes
                 .ChequeDate = .TrnDate
-                .TrnProcessType = TransProcessEnum.DayEnd
+                .TrnProcessType = TransProcessEnum.DayEndProcess
 
                 ' The record is saved with type Provision, which replaces the Transfer type set
                 ' above before the insert.
@@ -577,7 +577,7 @@ Partial Public Class bFDInterest_Old
                         .CrDr = TransactionNatureEnum.Credit
                         .Particulars = " Agg. Trsf. of Interest from AcNo. -  :" & mInterestPaidAcNo & " for Branch " & pBrCode & " A/c Type : " & Me(objDeposit.Acno)
 
-                        .TrnProcessType = TransProcessEnum.DayEnd
+                        .TrnProcessType = TransProcessEnum.DayEndProcess
                         If vlngDailyScrollId Then .ScrollID = vlngDailyScrollId
                         If .InsertUpdateRecord(DataUpdateEnum.Success) Then
                         End If

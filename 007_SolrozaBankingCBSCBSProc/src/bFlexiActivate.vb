@@ -687,7 +687,7 @@ Public Class bFlexiActivate
                                 .OperatorID = mvarUserId
                                 .Supervisor = mvarUserId
                                 .AuthorisationNode = mvarNodeID
-                                .TrnProcessType = TransProcessEnum.SystemGenerated
+                                .TrnProcessType = TransProcessEnum.SystemGeneratedTransaction
                                 .Particulars = "Payment transfer to " & mainAcNo
                             End With
                             ' NetPayable comes from the deposit loaded by the GetRecord call
@@ -716,7 +716,7 @@ Public Class bFlexiActivate
                                 .OperatorID = mvarUserId
                                 .Supervisor = mvarUserId
                                 .AuthorisationNode = mvarNodeID
-                                .TrnProcessType = TransProcessEnum.SystemGenerated
+                                .TrnProcessType = TransProcessEnum.SystemGeneratedTransaction
                                 lConS = .InsertUpdateRecord(DataUpdateEnum.Insert)
                             End With
 

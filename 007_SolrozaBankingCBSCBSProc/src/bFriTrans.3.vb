@@ -194,7 +194,7 @@ Partial Public Class bFriTrans
                                         .OperatorID = mvarUserId
                                         .Supervisor = mvarUserId
                                         .AuthorisationNode = mvarNodeID
-                                        .TrnProcessType = TransProcessEnum.System
+                                        .TrnProcessType = TransProcessEnum.SystemProcess
                                         .Particulars = "Payment transfer to " & drDepositMain("Acno")
                                     End With
                                     objDaily.isForSafixReversal = True
@@ -265,7 +265,7 @@ Partial Public Class bFriTrans
                                         .OperatorID = mvarUserId
                                         .Supervisor = mvarUserId
                                         .AuthorisationNode = mvarNodeID
-                                        .TrnProcessType = TransProcessEnum.System
+                                        .TrnProcessType = TransProcessEnum.SystemProcess
                                         blnResult = .InsertUpdateRecord(DataUpdateEnum.Insert)
                                         ' When there is a sweep charge, it is debited from the
                                         ' savings account and credited to the charge-received

@@ -349,7 +349,7 @@ NextRecord:
                         .SystemGenerated = 1
                         .VoucherTakenFrom = 1089
                         .VoucherType = 1
-                        .TrnProcessType = TransProcessEnum.SystemGenerated
+                        .TrnProcessType = TransProcessEnum.SystemGeneratedTransaction
                         .InsertUpdateRecord(DataUpdateEnum.Insert)
                         mScrollID = .ScrollID
                         mTDBatchNumn = .TDBatchNumber

@@ -296,7 +296,7 @@ Partial Public Class bibc
                 .VoucherNumber = 1
                 .VoucherTakenFrom = ModuleTypesEnum.Accounts
                 .VoucherType = VoucherTypesEnum.VTLetterOfCreditAcCancel
-                .TrnProcessType = TransProcessEnum.Batch
+                .TrnProcessType = TransProcessEnum.BatchProcessing
                 .DepositNumber = 0
                 .SystemGenerated = 1
                 If mTDBatchNumber > 0 Then

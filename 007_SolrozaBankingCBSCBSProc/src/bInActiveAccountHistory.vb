@@ -427,7 +427,7 @@ Public Class bInActiveAccountHistory
                     .Particulars = "In-Active Charges"
                     .TrnType = CShort(TransactionTypeEnum.VarCharges)
                     .CrDr = TransactionNatureEnum.Debit
-                    .TrnProcessType = TransProcessEnum.Others
+                    .TrnProcessType = TransProcessEnum.OtherTransactions
                     .SystemGenerated = 1
                     .EntryNode = CShort(NodeID)
                     .AuthorisationNode = CShort(NodeID)
@@ -441,7 +441,7 @@ Public Class bInActiveAccountHistory
                     ' transaction number. For account 1001 and debit TrnAuto 55 it reads
                     ' "In-Active Charges Against A/c:1001, Trans#55".
                     .Particulars = "In-Active Charges Against A/c:" & Acno & ", Trans#" & .TrnAuto
-                    .TrnProcessType = TransProcessEnum.Others
+                    .TrnProcessType = TransProcessEnum.OtherTransactions
                     .SystemGenerated = 1
                     ' Resetting TrnAuto makes the next InsertUpdateRecord create a new credit row.
                     ' Amount, branch, type, nodes and operator carry over from the debit

@@ -844,7 +844,7 @@ Public Class bInsurancePremiumRequest
                             .Supervisor = intTerminalId
                             .SystemGenerated = SystemGeneratedEnum.SystemGenerated
                             .Authorised = 1
-                            .TrnProcessType = TransProcessEnum.DayEnd
+                            .TrnProcessType = TransProcessEnum.DayEndProcess
 
                             ' The debit leg is posted only when the credit leg was saved. The same
                             ' transaction object is reused, so amount, voucher type, operator and
@@ -855,7 +855,7 @@ Public Class bInsurancePremiumRequest
                                 .CrDr = TransactionNatureEnum.Debit
                                 .Particulars = "Insurace Premium Appropriation Voucher " & objinsurancecontrol.AmortizationGLAcno
                                 .Authorised = 1
-                                .TrnProcessType = TransProcessEnum.DayEnd
+                                .TrnProcessType = TransProcessEnum.DayEndProcess
                                 .InsertUpdateRecord(DataUpdateEnum.Insert)
                             End If
                         End With
@@ -1111,7 +1111,7 @@ Public Class bInsurancePremiumRequest
                                     .Supervisor = intTerminalId
                                     .SystemGenerated = SystemGeneratedEnum.SystemGenerated
                                     .Authorised = 1
-                                    .TrnProcessType = TransProcessEnum.DayEnd
+                                    .TrnProcessType = TransProcessEnum.DayEndProcess
 
                                     ' As with appropriation, the reserve GL is debited only after
                                     ' the P&L credit was saved. The new leg reuses the amount and
@@ -1121,7 +1121,7 @@ Public Class bInsurancePremiumRequest
                                         .CrDr = TransactionNatureEnum.Debit
                                         .Particulars = "Insurace Premium reserve Voucher " & objinsurancecontrol.InsurancePLAcno
                                         .Authorised = 1
-                                        .TrnProcessType = TransProcessEnum.DayEnd
+                                        .TrnProcessType = TransProcessEnum.DayEndProcess
                                         .InsertUpdateRecord(DataUpdateEnum.Insert)
                                     End If
 

@@ -342,7 +342,7 @@ Public Class bLoanODChargesHistory
                 .Authorised = 1
                 .SystemGenerated = 1
                 .DenominationFlag = 1
-                .TrnProcessType = TransProcessEnum.Interest
+                .TrnProcessType = TransProcessEnum.InterestProcessing
                 .ValueDate = LastApplyDate
                 If .IsValid Then
                     If .InsertUpdateRecord(DataUpdateEnum.Insert) = True Then

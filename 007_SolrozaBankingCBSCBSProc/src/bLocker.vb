@@ -1389,7 +1389,7 @@ Public Class bLocker
             POBO.Particulars = "Locker Rent Appropriation GL Voucher For A/c " & Acno & "  (" & LockerType & "-" & LockerNumber & ")"
             POBO.VoucherTakenFrom = ModuleTypesEnum.Locker
             POBO.VoucherType = VoucherTypesEnum.eGeneralVoucher
-            POBO.TrnProcessType = TransProcessEnum.eSystemGenerated
+            POBO.TrnProcessType = TransProcessEnum.SystemGeneratedTransaction
             POBO.Authorised = 1
             POBO.DenominationFlag = 0
             POBO.SystemGenerated = 1

@@ -50,7 +50,7 @@ Partial Public Class bNewDate
                 .Supervisor = UserId
                 .SystemGenerated = True
                 .VoucherTakenFrom = ModuleTypesEnum.NewDate
-                .TrnProcessType = TransProcessEnum.EODProcesses
+                .TrnProcessType = TransProcessEnum.DayEndProcess
                 If VoucherType <> 0 Then .VoucherType = VoucherType Else .VoucherType = VoucherTypesEnum.Payment
                 ' VoucherType is cleared after use, so each posting must set its own type or it
                 ' falls back to Payment.

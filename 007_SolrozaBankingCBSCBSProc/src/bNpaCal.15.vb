@@ -210,7 +210,7 @@ Partial Public Class bNpaCal
                         .EntryNode = pNode
                         .Supervisor = pOpr
                         .AuthorisationNode = pNode
-                        .TrnProcessType = TransProcessEnum.EndOfDay
+                        .TrnProcessType = TransProcessEnum.DayEndProcess
                         .CurrencyAmount = .Amount
                         .SystemGenerated = 1
                         ' The receivable debit is posted only when the received credit went
@@ -219,7 +219,7 @@ Partial Public Class bNpaCal
                             .AcNo = clsAcType.InterestReceivableGLAcno
                             .CrDr = TransactionNatureEnum.Debit
                             .AcType = Me.gAccountType(.AcNo)
-                            .TrnProcessType = TransProcessEnum.EndOfDay
+                            .TrnProcessType = TransProcessEnum.DayEndProcess
                             Call .InsertUpdateRecord(DataUpdateEnum.Customize)
                         End If
                     End With
@@ -340,7 +340,7 @@ Partial Public Class bNpaCal
                         .EntryNode = pNode
                         .Supervisor = pOpr
                         .AuthorisationNode = pNode
-                        .TrnProcessType = TransProcessEnum.EndOfDay
+                        .TrnProcessType = TransProcessEnum.DayEndProcess
                         .CurrencyAmount = .Amount
                         .SystemGenerated = 1
 
@@ -358,7 +358,7 @@ Partial Public Class bNpaCal
                                 .CrDr = TransactionNatureEnum.Debit
                             End If
                             .AcType = Me.gAccountType(.AcNo)
-                            .TrnProcessType = TransProcessEnum.EndOfDay
+                            .TrnProcessType = TransProcessEnum.DayEndProcess
                             If .InsertUpdateRecord(DataUpdateEnum.Customize) = True Then
                                 'Direction to increase the Guaranteed Amount to honour the Outstanding Balance (Provision) amount for NPA Accounts
                                 If clsLoanGuarantee.GetRecord(dblAcNo) = True Then
@@ -451,7 +451,7 @@ Partial Public Class bNpaCal
                         .CurrencyAmount = .Amount
                         .CurrencyRate = 1
                         .TDBatchNumber = 0
-                        .TrnProcessType = TransProcessEnum.EndOfDay
+                        .TrnProcessType = TransProcessEnum.DayEndProcess
                         .InsertUpdateRecord(DataUpdateEnum.Customize)
                     End If
 
@@ -468,7 +468,7 @@ Partial Public Class bNpaCal
                         End If
                         .TrnType = TransactionTypesEnum.Clearing
                         .Amount = pInterestAmount
-                        .TrnProcessType = TransProcessEnum.EndOfDay
+                        .TrnProcessType = TransProcessEnum.DayEndProcess
                         .Particulars = "Receivable Interest Credit Against Party A/c# " & pAcno
                         .InsertUpdateRecord(DataUpdateEnum.Customize)
                     End If
@@ -483,7 +483,7 @@ Partial Public Class bNpaCal
                         End If
                         .TrnType = TransactionTypesEnum.Clearing
                         .Amount = pInterestAmount
-                        .TrnProcessType = TransProcessEnum.EndOfDay
+                        .TrnProcessType = TransProcessEnum.DayEndProcess
                         .Particulars = "Receivable Interest Debit Against Party A/c# " & pAcno
                         .InsertUpdateRecord(DataUpdateEnum.Customize)
                         .AcNo = pAcno
@@ -495,7 +495,7 @@ Partial Public Class bNpaCal
                         End If
                         .TrnType = TransactionTypesEnum.Clearing
                         .Amount = pInterestAmount
-                        .TrnProcessType = TransProcessEnum.EndOfDay
+                        .TrnProcessType = TransProcessEnum.DayEndProcess
                         .Particulars = "Receivable Interest Debit Against Party A/c# " & pAcno
                         .InsertUpdateRecord(DataUpdateEnum.Customize)
                     End If

@@ -326,7 +326,7 @@ Partial Public Class bNpaCal
                     .Supervisor = UserId
                     .TrnAuto = UserId
                     .Particulars = nParticular
-                    .TrnProcessType = TransProcessEnum.enuBatchProcess
+                    .TrnProcessType = TransProcessEnum.BatchProcessing
                     .VoucherType = VoucherTypesEnum.enuCash
 
                     .BranchCode = BrCode

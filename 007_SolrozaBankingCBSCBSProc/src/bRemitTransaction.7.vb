@@ -77,7 +77,7 @@ Partial Public Class bRemitTransaction : Inherits BusinessCommon
                         .DenominationFlag = 1
                         .CashierAuto = CashierAuto
                     End If
-                    .TrnProcessType = EnumClass.TransProcessEnum.System
+                    .TrnProcessType = EnumClass.TransProcessEnum.SystemProcess
                     If .IsValid Then
                         If Not .InsertUpdateRecord(EnumClass.DataUpdateEnum.Immediate) Then
                             PostAcEntryForChg = False
@@ -122,7 +122,7 @@ Partial Public Class bRemitTransaction : Inherits BusinessCommon
                                 .DenominationFlag = 1
                                 .CashierAuto = CashierAuto
                             End If
-                            .TrnProcessType = EnumClass.TransProcessEnum.System
+                            .TrnProcessType = EnumClass.TransProcessEnum.SystemProcess
                             .ChequeNumber = 0
                             If .IsValid Then
                                 If Not .InsertUpdateRecord(EnumClass.DataUpdateEnum.Immediate) Then
@@ -457,7 +457,7 @@ Partial Public Class bRemitTransaction : Inherits BusinessCommon
                     .DenominationFlag = 1
                     .CashierAuto = CashierAuto
                 End If
-                .TrnProcessType = EnumClass.TransProcessEnum.System
+                .TrnProcessType = EnumClass.TransProcessEnum.SystemProcess
                 ' A zero amount is skipped without error. This includes the fresh object created
                 ' above when Nothing is passed.
                 If .Amount <> 0 Then

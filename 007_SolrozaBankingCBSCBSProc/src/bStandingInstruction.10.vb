@@ -368,7 +368,7 @@ Partial Public Class bStandingInstruction
                             bDailyTrans.SystemGenerated = 1
                             bDailyTrans.VoucherTakenFrom = ModuleTypesEnum.SI
                             bDailyTrans.BranchCode = rowSI("BranchCode")
-                            bDailyTrans.TrnProcessType = TransProcessEnum.tpfSI
+                            bDailyTrans.TrnProcessType = TransProcessEnum.SI
                             If BaseType = BaseTypeEnum.Deposit And bDailyTrans.Accounts.AccountType.SchemeNature = "D" Then
                                 bDailyTrans.VoucherType = VoucherTypesEnum.vtfDPositSubstitution
                             Else
@@ -701,7 +701,7 @@ Partial Public Class bStandingInstruction
                                     bDailyTrans.OperatorID = UserId
                                     bDailyTrans.Supervisor = UserId
                                     bDailyTrans.SystemGenerated = 1
-                                    bDailyTrans.TrnProcessType = TransProcessEnum.tpfSI
+                                    bDailyTrans.TrnProcessType = TransProcessEnum.SI
                                     If BaseType = BaseTypeEnum.Deposit AndAlso strDebitDepositNature = "D" Then
                                         bDailyTrans.VoucherType = VoucherTypesEnum.vtfDPositSubstitution
                                     Else
@@ -733,7 +733,7 @@ Partial Public Class bStandingInstruction
                                     bDailyTrans.OperatorID = UserId
                                     bDailyTrans.Supervisor = UserId
                                     bDailyTrans.SystemGenerated = 1
-                                    bDailyTrans.TrnProcessType = TransProcessEnum.tpfSI
+                                    bDailyTrans.TrnProcessType = TransProcessEnum.SI
                                     bDailyTrans.VoucherType = VoucherTypesEnum.vtfContra
                                     bDailyTrans.ServiceTaxVoucherInfo = rowSI("STSIChargesVoucherInfo") & ""
                                     bDailyTrans.InsertUpdateRecord(DataUpdateEnum.Insert)

@@ -484,7 +484,7 @@ Partial Public Class bStandingInstruction : Inherits BusinessCommon
                                 .Authorised = AuthorizationEnum.eAuthorized
                                 .SystemGenerated = 1
                                 .DenominationFlag = DenominationFlagEnum.eWithoutDenomination
-                                .TrnProcessType = TransProcessEnum.eSystemGeneratedTransaction
+                                .TrnProcessType = TransProcessEnum.SystemGeneratedTransaction
                                 ' This is oTrans.TrnDate, which was set above.
                                 .ValueDate = .TrnDate
                                 .ScrollID = 0
@@ -510,7 +510,7 @@ Partial Public Class bStandingInstruction : Inherits BusinessCommon
                                     .Authorised = AuthorizationEnum.eAuthorized
                                     .SystemGenerated = 1
                                     .DenominationFlag = DenominationFlagEnum.eWithoutDenomination
-                                    .TrnProcessType = TransProcessEnum.eSystemGeneratedTransaction
+                                    .TrnProcessType = TransProcessEnum.SystemGeneratedTransaction
                                     .ValueDate = .TrnDate
                                     .ScrollID = 0
                                     .TDBatchNumber = 0
@@ -566,7 +566,7 @@ Partial Public Class bStandingInstruction : Inherits BusinessCommon
                                 obj4.SystemGenerated = 1
                                 'Assuming that all these will be done in Local Currency
                                 obj4.DenominationFlag = DenominationFlagEnum.eWithoutDenomination
-                                obj4.TrnProcessType = TransProcessEnum.eSystemGeneratedTransaction
+                                obj4.TrnProcessType = TransProcessEnum.SystemGeneratedTransaction
                                 obj4.ValueDate = obj4.TrnDate
                                 obj4.CurrencyAmount = dr("CreationCharges")
                                 obj4.CurrencyRate = 1

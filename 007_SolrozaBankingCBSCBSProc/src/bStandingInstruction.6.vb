@@ -497,7 +497,7 @@ Partial Public Class bStandingInstruction
                                                 ' break-up. The vs*3 values are read only after
                                                 ' FillLoanInfoCommon has run.
                                                 objDailyTransactions.Authorised = AuthorisedEnum.UnAuthorised
-                                                objDailyTransactions.TrnProcessType = EnumClass.TransProcessEnum.Others
+                                                objDailyTransactions.TrnProcessType = EnumClass.TransProcessEnum.OtherTransactions
                                                 objDailyTransactions.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                                 If objTrn Is Nothing Then objTrn = New uDailyTransactions
                                                 With objTrn

@@ -616,9 +616,9 @@ Public Class bSuretyMaster
             blnReject = False
             Pass = False
 
-            If AuthoId = Enums.EnumClass.AuthoIDEnum.Delete Or AuthoId = Enums.EnumClass.AuthoIDEnum.Correction Then
+            If AuthoId = Enums.EnumClass.AuthoIDEnum.Deletion Or AuthoId = Enums.EnumClass.AuthoIDEnum.Correction Then
                 If GetRecordByCustomer(BranchID, iCustNo) Then
-                    If AuthoId = Enums.EnumClass.AuthoIDEnum.Delete Then
+                    If AuthoId = Enums.EnumClass.AuthoIDEnum.Deletion Then
                         ' For Delete, the Supervisor the caller set before the reload is put back
                         ' on the record.
                         Supervisor = lgSPR
@@ -665,9 +665,9 @@ Public Class bSuretyMaster
             blnReject = False
             Reject = False
 
-            If AuthoId = Enums.EnumClass.AuthoIDEnum.Delete Or AuthoId = Enums.EnumClass.AuthoIDEnum.Correction Then
+            If AuthoId = Enums.EnumClass.AuthoIDEnum.Deletion Or AuthoId = Enums.EnumClass.AuthoIDEnum.Correction Then
                 If GetRecordByCustomer(BranchID, iCustNo) Then
-                    If AuthoId = Enums.EnumClass.AuthoIDEnum.Delete Then
+                    If AuthoId = Enums.EnumClass.AuthoIDEnum.Deletion Then
                         mData = New dSuretyMaster
                         ' Delete only marks the row as deleted. The data layer's
                         ' InsertUpdateRecord is then called directly, so FillRs and the flag logic

@@ -1556,7 +1556,7 @@ ProcExit:
                     .TrnType = TransactionTypeEnum.Transfer
                 End If
 
-                .TrnProcessType = TransProcessEnum.AutoTransaction
+                .TrnProcessType = TransProcessEnum.AutomaticTransaction
                 If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                     .SaveAll()
                     ' DailyAuto ends up holding the credit leg's TrnAuto, replacing the debit
@@ -1772,7 +1772,7 @@ DepWiseReversal:
                 .BranchCode = Me.BranchCode
                 .Amount = Me.TDSAmount
                 .Authorised = 1
-                .TrnProcessType = TransProcessEnum.AutoTransaction '5
+                .TrnProcessType = TransProcessEnum.AutomaticTransaction '5
                 If .IsValid Then
                     If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                         'INsert Entry for this A/c nO so that IT does not find it Tallying
@@ -1813,7 +1813,7 @@ DepWiseReversal:
                         .TrnType = TransactionTypeEnum.CASH
                         .DenominationFlag = 0
                         .Authorised = 1
-                        .TrnProcessType = TransProcessEnum.AutoTransaction  '5
+                        .TrnProcessType = TransProcessEnum.AutomaticTransaction  '5
                         If .IsValid Then
                             If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
 
@@ -1944,7 +1944,7 @@ ProcExit:
                     .Authorised = 1
                     .SystemGenerated = 1
                     .DenominationFlag = 1
-                    .TrnProcessType = TransProcessEnum.AutoTransaction '5
+                    .TrnProcessType = TransProcessEnum.AutomaticTransaction '5
 
                     If .IsValid Then
                         If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
@@ -2000,7 +2000,7 @@ ProcExit:
                     .Authorised = 1
                     .SystemGenerated = 1
                     .DenominationFlag = 1
-                    .TrnProcessType = TransProcessEnum.AutoTransaction '5
+                    .TrnProcessType = TransProcessEnum.AutomaticTransaction '5
                     If .IsValid Then
                         If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                             auto = .ScrollID
@@ -2206,7 +2206,7 @@ ProcExit:
                     .Authorised = 1
                     .SystemGenerated = 1
                     .DenominationFlag = 1
-                    .TrnProcessType = TransProcessEnum.AutoTransaction '5
+                    .TrnProcessType = TransProcessEnum.AutomaticTransaction '5
 
                     If .IsValid Then
                         If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
@@ -2247,7 +2247,7 @@ ProcExit:
                     .Authorised = 1
                     .SystemGenerated = 1
                     .DenominationFlag = 1
-                    .TrnProcessType = TransProcessEnum.AutoTransaction '5
+                    .TrnProcessType = TransProcessEnum.AutomaticTransaction '5
 
                     If .IsValid Then
                         If .InsertUpdateRecord(DataUpdateEnum.Insert) Then

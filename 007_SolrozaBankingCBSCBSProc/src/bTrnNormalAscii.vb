@@ -506,7 +506,7 @@ Public Class bTrnNormalAscii
                 .TrnType = 3
                 .OperatorID = OperatorID
                 .EntryNode = EntryNode
-                .TrnProcessType = TransProcessEnum.EntryMode
+                .TrnProcessType = TransProcessEnum.Entry
                 lblnIsValid = .IsValid
                 If Not lblnIsValid Then
                     ' The account name is copied whether or not validation passed, so a caller can

@@ -28,7 +28,7 @@ Partial Public Class bibc
                     .ChequeNumber = 0
                     .ChequeDate = pWorkingDate
                     .Authorised = 1
-                    .TrnProcessType = EnumClass.TransProcessEnum.SystemGenerated
+                    .TrnProcessType = EnumClass.TransProcessEnum.SystemGeneratedTransaction
                     .DenominationFlag = 1
                     .SystemGenerated = 1
                     .BranchCode = BranchCode
@@ -67,7 +67,7 @@ Partial Public Class bibc
                     .ChequeNumber = 0
                     .ChequeDate = pWorkingDate
                     .Authorised = 1
-                    .TrnProcessType = EnumClass.TransProcessEnum.SystemGenerated
+                    .TrnProcessType = EnumClass.TransProcessEnum.SystemGeneratedTransaction
                     .DenominationFlag = 1
                     .SystemGenerated = 1
                     .BranchCode = BranchCode
@@ -116,7 +116,7 @@ Partial Public Class bibc
                     .ChequeNumber = 0
                     .ChequeDate = pWorkingDate
                     .Authorised = 1
-                    .TrnProcessType = EnumClass.TransProcessEnum.SystemGenerated
+                    .TrnProcessType = EnumClass.TransProcessEnum.SystemGeneratedTransaction
                     .DenominationFlag = 1
                     .SystemGenerated = 1
                     .BranchCode = BranchCode
@@ -159,7 +159,7 @@ Partial Public Class bibc
                     .ChequeNumber = 0
                     .ChequeDate = pWorkingDate
                     .Authorised = 1
-                    .TrnProcessType = EnumClass.TransProcessEnum.SystemGenerated
+                    .TrnProcessType = EnumClass.TransProcessEnum.SystemGeneratedTransaction
                     .DenominationFlag = 1
                     .SystemGenerated = 1
                     .BranchCode = BranchCode

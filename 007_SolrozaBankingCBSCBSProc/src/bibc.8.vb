@@ -38,7 +38,7 @@ Partial Public Class bibc
                     .ChequeNumber = 0
                     .ChequeDate = pWorkingDate
                     .Authorised = 1
-                    .TrnProcessType = EnumClass.TransProcessEnum.enmClearing
+                    .TrnProcessType = EnumClass.TransProcessEnum.ClearingTransaction
                     .DenominationFlag = 1
                     .SystemGenerated = 1
                     .BranchCode = BranchCode

@@ -475,7 +475,7 @@ Partial Public Class uCleringTransactions
                 .Authorised = 1
                 .SystemGenerated = 1
                 .DenominationFlag = 0
-                .TrnProcessType = TransProcessEnum.General
+                .TrnProcessType = TransProcessEnum.GeneralTransaction
                 If .Amount <> 0 Then
                     If .InsertUpdateRecord(1) = True Then Exit Function
                     ErrorStr = ErrorStr & .ErrorStr

@@ -404,7 +404,7 @@ Partial Public Class uCleringTransactions
                     .AuthorisationNode = EntryNode
                     .AuthorisationTime = Now
                     .SystemGenerated = 1
-                    .TrnProcessType = TransProcessEnum.Clearing
+                    .TrnProcessType = TransProcessEnum.ClearingTransaction
                     ' An insert failure exits before the bill is marked realised. This method does
                     ' not undo the legs it has already inserted.
                     If Not .InsertUpdateRecord(DataUpdateEnum.Insert) Then
@@ -424,7 +424,7 @@ Partial Public Class uCleringTransactions
                             .Particulars = "By OCC/OBC Recv. " & cocc.BillCtrlType & " " & cocc.Number & " " & cocc.occdate
                             .ValueDate = DBNull.Value
                             .SystemGenerated = 1
-                            .TrnProcessType = TransProcessEnum.Clearing
+                            .TrnProcessType = TransProcessEnum.ClearingTransaction
                             .ChequeNumber = cocc.chqddno
                             .ChequeDate = cocc.chqdddate
                             If Not .InsertUpdateRecord(DataUpdateEnum.Insert) Then
@@ -444,7 +444,7 @@ Partial Public Class uCleringTransactions
                         .Particulars = "By OCC/OBC Recv. Purchase"
                         .ValueDate = DBNull.Value
                         .SystemGenerated = 1
-                        .TrnProcessType = TransProcessEnum.Clearing
+                        .TrnProcessType = TransProcessEnum.ClearingTransaction
                         ' The cheque fields are cleared because the party leg above may have set
                         ' them on this reused object.
                         .ChequeNumber = 0
@@ -502,7 +502,7 @@ Partial Public Class uCleringTransactions
                     .BranchCode = BranchCode
                     .AuthorisationTime = Now
                     .SystemGenerated = 1
-                    .TrnProcessType = TransProcessEnum.Clearing
+                    .TrnProcessType = TransProcessEnum.ClearingTransaction
                     .AcNo = cocc.Acno
                     ' mPartyAcno is set before the first insert, so the caller receives the party
                     ' account even when an insert fails.
@@ -513,7 +513,7 @@ Partial Public Class uCleringTransactions
                     .Particulars = "By OCC/OBC Recv. Return"
                     .ValueDate = DBNull.Value
                     .SystemGenerated = 1
-                    .TrnProcessType = TransProcessEnum.Clearing
+                    .TrnProcessType = TransProcessEnum.ClearingTransaction
                     If Not .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                         GenerateLCPVoucherReturn = False
                         Exit Function
@@ -529,7 +529,7 @@ Partial Public Class uCleringTransactions
                     .Particulars = "By OCC/OBC Recv. Return to GL"
                     .ValueDate = DBNull.Value
                     .SystemGenerated = 1
-                    .TrnProcessType = TransProcessEnum.Clearing
+                    .TrnProcessType = TransProcessEnum.ClearingTransaction
                     If Not .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                         GenerateLCPVoucherReturn = False
                         Exit Function

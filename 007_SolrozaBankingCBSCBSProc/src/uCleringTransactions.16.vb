@@ -36,7 +36,7 @@ Partial Public Class uCleringTransactions
                 .EntryTime = Now
                 ' Tags the trial debit with the transfer batch number held on the instance.
                 .ScrollID = dblTrfBatchNo
-                .TrnProcessType = TransProcessEnum.ptOnLine
+                .TrnProcessType = TransProcessEnum.OnlineProcess
                 .BranchCode = BranchCode
                 .CurrencyCode = CurrencyCode
                 IsBalAvailableForChg = .IsPassing(0, mvarReturnOperator, "")

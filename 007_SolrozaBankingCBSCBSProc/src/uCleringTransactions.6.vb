@@ -117,7 +117,7 @@ Partial Public Class uCleringTransactions
                         objTo.ClearingDetails.Branch = ClgBranch
                         objTo.ClearingDetails.TrnDate = TrnDate
                         objTo.ClearingDetails.BookingDate = TrnDate
-                        objTo.TrnProcessType = TransProcessEnum.Clearing
+                        objTo.TrnProcessType = TransProcessEnum.ClearingTransaction
                         If (ConfigurationManager.AppSettings("BankShortName") & "").ToUpper = "SDCB" Then
                             If dtSpl Is Nothing Then dtSpl = New dTrnSpl
                             dtbTo = dtSpl.GetAcDetails(objTo.AcNo)

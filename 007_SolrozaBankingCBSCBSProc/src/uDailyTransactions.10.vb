@@ -78,7 +78,7 @@ Partial Public Class uDailyTransactions
                     bLoadingOthPay = False
                     '*************************************************************
 
-                ElseIf TrnProcessType = TransProcessEnum.TransDeleted And PostOffLine = False Then
+                ElseIf TrnProcessType = TransProcessEnum.Deletion And PostOffLine = False Then
                     '****** DELETION IN OTHER PAYMENT *******
 
                     bLoadingOthPay = True
@@ -127,7 +127,7 @@ Partial Public Class uDailyTransactions
 
             ' For TransChanged both blocks run, in this order. The record is written with
             ' UpdateMode first, then a challan number is assigned and written as an update.
-            If TrnProcessType = TransProcessEnum.TransAuthorised Or TrnProcessType = TransProcessEnum.TransChanged Then
+            If TrnProcessType = TransProcessEnum.Authorisation Or TrnProcessType = TransProcessEnum.TransChanged Then
                 With GovtDetailsObj
                     ' The challan number uses the account, date and branch already on
                     ' GovtDetailsObj. For TransAuthorised these are not set in this method, so the
@@ -135,7 +135,7 @@ Partial Public Class uDailyTransactions
                     .ChallanNo = .GetNextChallanNo(.Acno, .TrnDate, .BranchCode)
                     bRetStatus = .InsertUpdateRecord(DataUpdateEnum.Update)
                 End With
-            ElseIf TrnProcessType = TransProcessEnum.TransDeleted Then
+            ElseIf TrnProcessType = TransProcessEnum.Deletion Then
                 With GovtDetailsObj
                     ' A deletion clears Valid and updates the row; the row is not removed.
                     .Valid = 0

@@ -56,7 +56,7 @@ Partial Public Class uDailyTransactions
             End If
 
             If UpdateMode = DataUpdateEnum.Insert Then
-                If (TrnProcessType = TransProcessEnum.TransAuthorisation Or TrnProcessType = TransProcessEnum.TransThroughJournals) _
+                If (TrnProcessType = TransProcessEnum.Authorisation Or TrnProcessType = TransProcessEnum.TransThroughJournals) _
                 And _
                     (mvarStatus = TransStatusEnum.UnAuthorisedStatus) Then
                     If (mvarVoucherType = VoucherTypesEnum.RecoverLoans Or mvarVoucherType = VoucherTypesEnum.RecoveryLoans) Then
@@ -79,15 +79,15 @@ Partial Public Class uDailyTransactions
                 ' And binds tighter than Or, so PostOffLine alone makes this branch post the
                 ' balance, whatever TrnProcessType is. The same grouping applies to the rejection
                 ' and deletion tests below.
-                If TrnProcessType = TransProcessEnum.TransAuthorisation And Not mvarOffLineInd = OffLineIndEnum.OffLine Or PostOffLine Then
+                If TrnProcessType = TransProcessEnum.Authorisation And Not mvarOffLineInd = OffLineIndEnum.OffLine Or PostOffLine Then
                     UpdateAccounts = objTrans.UpdateBalance(mvarAcNo, CShort(mvarCrDr), mvarAmount, TrnProcessType, CShort(mvarBaseType), mvarBranchCode)
                 End If
-                If TrnProcessType = TransProcessEnum.TransRejection And Not mvarOffLineInd = OffLineIndEnum.OffLine Or PostOffLine Then
+                If TrnProcessType = TransProcessEnum.Rejected And Not mvarOffLineInd = OffLineIndEnum.OffLine Or PostOffLine Then
                     ' Rejection only closes the deposit for recovery-loan vouchers whose nature
                     ' value is below 4. Other rejections leave balances as they are.
                     If mvarCrDr < 4 And (mvarVoucherType = VoucherTypesEnum.RecoverLoans Or mvarVoucherType = VoucherTypesEnum.RecoveryLoans) Then UpdateAccounts = objTrans.MarkDepositAsClosed(mvarAcNo, mvarDepositNumber)
                 End If
-                If TrnProcessType = TransProcessEnum.TransDeletion And Not mvarOffLineInd = OffLineIndEnum.OffLine Or PostOffLine Then
+                If TrnProcessType = TransProcessEnum.Deletion And Not mvarOffLineInd = OffLineIndEnum.OffLine Or PostOffLine Then
                     ' Deletions with TrnType 26 or above, or VoucherType 1011 or 1012, report
                     ' success without touching any balance or cheque indicator.
                     If TrnType >= 26 Or VoucherType = 1011 Or VoucherType = 1012 Then Return True
@@ -103,7 +103,7 @@ Partial Public Class uDailyTransactions
                     End If
 
                     'DD,PO,TR cheque deletions in int sb2 account banks only.
-                    If TrnProcessType = TransProcessEnum.TransDeletion And GetBankNature() = BankNature.SB2 And mvarBaseType = BaseTypeEnum.Deposit And CrDr > 3 And (TrnType = 21 Or TrnType = 15) Then
+                    If TrnProcessType = TransProcessEnum.Deletion And GetBankNature() = BankNature.SB2 And mvarBaseType = BaseTypeEnum.Deposit And CrDr > 3 And (TrnType = 21 Or TrnType = 15) Then
                         If VoucherType = VoucherTypesEnum.DemandDrafts Then objTrans.UpdateAccountMastForInd7Int(mvarAcNo, mvarAmount, 1)
                         If VoucherType = VoucherTypesEnum.PayOrders Then objTrans.UpdateAccountMastForInd7Int(mvarAcNo, mvarAmount, 2)
                         If VoucherType = VoucherTypesEnum.Transfer Then objTrans.UpdateAccountMastForInd7Int(mvarAcNo, mvarAmount, 3)
@@ -129,7 +129,7 @@ Partial Public Class uDailyTransactions
 
             ' Only unauthorised-status vouchers are posted on insert. Vouchers already at another
             ' status leave balances unchanged.
-            If (TrnProcessType = TransProcessEnum.TransAuthorisation Or TrnProcessType = TransProcessEnum.TransThroughJournals) _
+            If (TrnProcessType = TransProcessEnum.Authorisation Or TrnProcessType = TransProcessEnum.TransThroughJournals) _
             And _
                 (mvarStatus = TransStatusEnum.UnAuthorisedStatus) _
             Then
@@ -160,13 +160,13 @@ Partial Public Class uDailyTransactions
                                 ' Authorisation posts straight to the clear balance. Journal
                                 ' entries, the other process type the caller sends here, go to
                                 ' pending clearing.
-                                If TrnProcessType = TransProcessEnum.TransAuthorisation Then
+                                If TrnProcessType = TransProcessEnum.Authorisation Then
                                     .GLPL.ClearBalance += mvarAmount
                                 Else
                                     .GLPL.PendingClg += mvarAmount
                                 End If
                             Case TransactionNatureEnum.CashB, TransactionNatureEnum.LocalC, TransactionNatureEnum.Debit
-                                If TrnProcessType = TransProcessEnum.TransAuthorisation Then
+                                If TrnProcessType = TransProcessEnum.Authorisation Then
                                     .GLPL.ClearBalance -= mvarAmount
                                 Else
                                     .GLPL.PendingClg -= mvarAmount
@@ -180,13 +180,13 @@ Partial Public Class uDailyTransactions
 
                         Select Case CrDr
                             Case TransactionNatureEnum.Cash, TransactionNatureEnum.Local, TransactionNatureEnum.Credit
-                                If TrnProcessType = TransProcessEnum.TransAuthorisation Then
+                                If TrnProcessType = TransProcessEnum.Authorisation Then
                                     .AccountMaster.ClearBalance += mvarAmount
                                 Else
                                     .AccountMaster.PendingClg += mvarAmount
                                 End If
                             Case TransactionNatureEnum.CashB, TransactionNatureEnum.LocalC, TransactionNatureEnum.Debit
-                                If TrnProcessType = TransProcessEnum.TransAuthorisation Then
+                                If TrnProcessType = TransProcessEnum.Authorisation Then
                                     .AccountMaster.ClearBalance -= mvarAmount
                                 Else
                                     .AccountMaster.PendingClg -= mvarAmount
@@ -264,15 +264,15 @@ Partial Public Class uDailyTransactions
             ' VB evaluates And before Or, so this reads (authorisation And not offline) Or
             ' PostOffLine. PostOffLine alone therefore routes any process type, rejection and
             ' deletion included, to the authorisation posting.
-            If TrnProcessType = TransProcessEnum.TransAuthorisation And Not mvarOffLineInd = OffLineIndEnum.OffLine Or PostOffLine _
+            If TrnProcessType = TransProcessEnum.Authorisation And Not mvarOffLineInd = OffLineIndEnum.OffLine Or PostOffLine _
                 Then
                 UpdateAccountsUpdateMode = UpdateAccountsUpdateModeAutho()
-            ElseIf TrnProcessType = TransProcessEnum.TransRejection _
+            ElseIf TrnProcessType = TransProcessEnum.Rejected _
                 Then
                 ' When the voucher is offline this branch assigns nothing, so the function returns
                 ' the Boolean default, False.
                 If Not mvarOffLineInd = OffLineIndEnum.OffLine Then UpdateAccountsUpdateMode = UpdateAccountsUpdateModeReject()
-            ElseIf TrnProcessType = TransProcessEnum.TransDeletion _
+            ElseIf TrnProcessType = TransProcessEnum.Deletion _
                 Then
                 UpdateAccountsUpdateMode = UpdateAccountsUpdateModeDelete()
             Else
@@ -325,7 +325,7 @@ Partial Public Class uDailyTransactions
                                     Case TransactionNatureEnum.CashB, TransactionNatureEnum.LocalC, TransactionNatureEnum.Debit
                                         Select Case VoucherType
                                             Case VoucherTypesEnum.SBFAEmi 'emi 5+2 
-                                                If TrnProcessType = TransProcessEnum.TransAuthorisation Then
+                                                If TrnProcessType = TransProcessEnum.Authorisation Then
                                                     Accounts.DepositMaster.Status = 9
                                                     UpdateAccountsUpdateMode = Accounts.DepositMaster.InsertUpdateRecord(DataUpdateEnum.Update)
                                                 End If
@@ -504,7 +504,7 @@ Partial Public Class uDailyTransactions
 
                 ' A TOD entry is generated only for authorised debits in insert or update mode.
                 ' Other debit paths only update cheque details.
-                If TrnProcessType = TransProcessEnum.TransAuthorisation And mvarAuthorised = 1 _
+                If TrnProcessType = TransProcessEnum.Authorisation And mvarAuthorised = 1 _
                     And (UpdateMode = DataUpdateEnum.Insert Or UpdateMode = DataUpdateEnum.Update) Then
                     ' The TOD entry is recorded under the supervisor when one is set and under the
                     ' operator when the supervisor is 0. CDate throws if mvarTrnDate cannot be
@@ -515,7 +515,7 @@ Partial Public Class uDailyTransactions
                 End If
 
                 'call updatechequedetails in update mode
-                If TrnProcessType = TransProcessEnum.TransAuthorisation Or PostOffLine Then UpdateChequeDetails(UpdateMode)
+                If TrnProcessType = TransProcessEnum.Authorisation Or PostOffLine Then UpdateChequeDetails(UpdateMode)
 
                 'Call updatechequedetails in insert mode only for those occurences like loan disbursement or GL operation when their auth details are entered while entering transaction(unathorisation). In case of this unauth amt is flaged of amt flags.
                 If TrnProcessType = TransProcessEnum.TransInComplete And Not PostOffLine _

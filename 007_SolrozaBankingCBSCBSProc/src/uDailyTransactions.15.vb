@@ -222,7 +222,7 @@ Partial Public Class uDailyTransactions
             End If
             ochgDailyTr.VoucherType = VoucherTypesEnum.Transfer
             ochgDailyTr.VoucherTakenFrom = ModuleTypesEnum.DailyTransactions
-            ochgDailyTr.TrnProcessType = TransProcessEnum.Transfer
+            ochgDailyTr.TrnProcessType = TransProcessEnum.TransferVoucher
             ochgDailyTr.Status = 0
             ochgDailyTr.DenominationFlag = 1
             ochgDailyTr.SystemGenerated = 1

@@ -29,7 +29,7 @@ Partial Public Class uDailyTransactions
             ' On entry, the locker line is stamped with this transaction's account, branch, auto
             ' number and date so that reversal and deletion can find it later by branch, date and
             ' auto number.
-            If mvarVoucherType = VoucherTypesEnum.vtLocker And TrnProcessType = TransProcessEnum.TrnEntry _
+            If mvarVoucherType = VoucherTypesEnum.vtLocker And TrnProcessType = TransProcessEnum.Entry _
                 And PostOffLine = False Then
                 If LockerDetails Is Nothing Then
                     LockerDetails = New bTrnLocker
@@ -501,7 +501,7 @@ Exit_fun:
             ' working date.
             ValueDate = vNewEffectiveDate
             TrnDate = dtCurrenWorkingDate
-            TrnProcessType = TransProcessEnum.TrnEntry
+            TrnProcessType = TransProcessEnum.Entry
 
             If vChqDt = "" Then
                 ChequeDate = dtCurrenWorkingDate
@@ -540,7 +540,7 @@ Exit_fun:
             ' Reset so the second insert gets its own auto number. strReturn already holds the
             ' first entry's number.
             Auto_Renamed = 0
-            TrnProcessType = TransProcessEnum.TrnEntry
+            TrnProcessType = TransProcessEnum.Entry
 
             If InsertUpdateRecord(DataUpdateEnum.Insert) = False Then
                 ErrorStr = GetBusinessMessage(BusinessCommon.BusinessResource.TransResource,

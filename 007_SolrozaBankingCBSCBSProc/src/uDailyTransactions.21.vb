@@ -271,7 +271,7 @@ Partial Public Class uDailyTransactions
             EntryNode = CShort(pNodeId)
             AuthorisationNode = CShort(pNodeId)
             AuthorisationTime = Now
-            TrnProcessType = CType(EnumClass.TransProcessEnum.System, EnumClass.TransProcessEnum)
+            TrnProcessType = CType(EnumClass.TransProcessEnum.SystemProcess, EnumClass.TransProcessEnum)
             SystemGenerated = 1
             VoucherTakenFrom = EnumClass.ModuleTypesEnum.ByCBS
             VoucherType = EnumClass.VoucherTypesEnum.IR_Returned_Charges
@@ -292,7 +292,7 @@ Partial Public Class uDailyTransactions
                 ' because the second insert has not run yet.
                 Particulars = "IR Return charges, Against Acno:" & dblAcNo & " And Trans# " & Auto_Renamed
                 AuthorisationTime = Now
-                TrnProcessType = CType(EnumClass.TransProcessEnum.System, EnumClass.TransProcessEnum)
+                TrnProcessType = CType(EnumClass.TransProcessEnum.SystemProcess, EnumClass.TransProcessEnum)
                 CurrencyCode = vCurrency
                 CurrencyAmount = Amount
                 CurrencyRate = 1

@@ -57,7 +57,7 @@ Partial Public Class uDailyTransactions
                     Me.TrnType = TransactionTypesEnum.FundsTransfered
                     Me.Particulars = "Funds Transfered To A/c:" & dblCrAcno & " , Amount:" & decChargeAmount
 
-                    Me.TrnProcessType = TransProcessEnum.Clearing
+                    Me.TrnProcessType = TransProcessEnum.ClearingTransaction
                     Me.SystemGenerated = SystemGeneratedEnum.SystemGenerated
                     Me.VoucherType = VoucherTypesEnum.StandardVoucher
                     Me.VoucherTakenFrom = ModuleTypesEnum.FixedDeposit
@@ -92,7 +92,7 @@ Partial Public Class uDailyTransactions
                 Me.AcNo = dblCrAcno
                 Me.CrDr = TransactionNatureEnum.Credit
                 Me.Amount = dblTotTransfer
-                Me.TrnProcessType = TransProcessEnum.Clearing
+                Me.TrnProcessType = TransProcessEnum.ClearingTransaction
 
                 ' A long list of source accounts is cut at 100 characters.
                 Me.Particulars = Microsoft.VisualBasic.Left("Funds transfered from a/cs:" & strDebitAcs, 100)
@@ -119,7 +119,7 @@ Partial Public Class uDailyTransactions
                     Me.CrDr = TransactionNatureEnum.Debit
                     Me.TrnType = TransactionTypesEnum.Charges
                     Me.Particulars = "Funds Sweeping Charges"
-                    Me.TrnProcessType = TransProcessEnum.Clearing
+                    Me.TrnProcessType = TransProcessEnum.ClearingTransaction
                     bRetValue = Me.InsertUpdateRecord(DataUpdateEnum.Insert)
                     If bRetValue Then
                         RaiseEvent NotifyEventMsg(String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0375"), decChgAmt, Me.Auto_Renamed))
@@ -136,7 +136,7 @@ Partial Public Class uDailyTransactions
                     ' debit just posted.
                     Me.Particulars = "Funds Sweeping Charges For A/c:" & dblCrAcno & " Against Trans#:" & Me.Auto_Renamed
                     Me.Auto_Renamed = 0
-                    Me.TrnProcessType = TransProcessEnum.Clearing
+                    Me.TrnProcessType = TransProcessEnum.ClearingTransaction
                     bRetValue = Me.InsertUpdateRecord(DataUpdateEnum.Insert)
                     If bRetValue Then
                         RaiseEvent NotifyEventMsg(String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0377"), decChgAmt, Me.Auto_Renamed))

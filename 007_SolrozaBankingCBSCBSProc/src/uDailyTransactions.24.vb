@@ -55,7 +55,7 @@ Partial Public Class uDailyTransactions
                 VoucherTakenFrom = ModuleTypesEnum.LoanDisbursement
                 Particulars = "Loan Principle Reversal Voucher Agst Rec:" & lgOrgRecNo
                 ChequeDate = vrSysDate
-                TrnProcessType = TransProcessEnum.Automatic
+                TrnProcessType = TransProcessEnum.AutomaticTransaction
 
                 blnfound = InsertUpdateRecord(DataUpdateEnum.Insert)
                 If blnfound Then
@@ -89,7 +89,7 @@ Partial Public Class uDailyTransactions
                 CrDr = TransactionNatureEnum.Debit
                 VoucherType = VoucherTypesEnum.LoanDisbursementVoucher
                 Particulars = "Loan Principle Voucher Thru Rev,Agst Rec:" & lgOrgRecNo & " And Agst Dr A/c:" & dblOrgAcno
-                TrnProcessType = TransProcessEnum.Automatic
+                TrnProcessType = TransProcessEnum.AutomaticTransaction
 
 
                 blnfound = InsertUpdateRecord(DataUpdateEnum.Insert)
@@ -383,7 +383,7 @@ LastLine:
                     VoucherTakenFrom = ModuleTypesEnum.LoanDisbursement
                     Operator_Renamed = lgOpr
                     EntryNode = lgNodeId
-                    TrnProcessType = TransProcessEnum.Automatic
+                    TrnProcessType = TransProcessEnum.AutomaticTransaction
 
                     ' ErrorStr is not set here when IsValid fails.
                     If Not IsValid() Then
@@ -405,7 +405,7 @@ LastLine:
                         CrDr = TransactionNatureEnum.Credit
                         VoucherType = VoucherTypesEnum.TransferVoucher
                         SystemGenerated = 1
-                        TrnProcessType = TransProcessEnum.Automatic
+                        TrnProcessType = TransProcessEnum.AutomaticTransaction
                         ' The debit is already inserted when this check fails, so a False
                         ' result here does not mean nothing was posted.
                         If Not IsValid() Then

@@ -502,7 +502,7 @@ Partial Public Class uDailyTransactions
             CorrectionNode = pDelNode
             DeleteFlag = 1
             mvarStatus = 1
-            TrnProcessType = TransProcessEnum.TransDeletion
+            TrnProcessType = TransProcessEnum.Deletion
             Return InsertUpdateRecord(DataUpdateEnum.Update)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "DeleteTrn", g_modName)

@@ -51,7 +51,7 @@ Partial Public Class uDailyTransactions
                 ' For vouchers other than a disbursement, servicechgAmount stays 0, so the charge
                 ' argument here is 0 minus mvarClearBalanceForLoanDisb. This entry is written
                 ' before the master row is saved at the end.
-                blnReturnedValue = objTrans.MakeEntryInTrnLoanDetails(mvarBranchCode, mvarAcNo, mvarAmount - mvarClearBalanceForLoanDisb, servicechgAmount - mvarClearBalanceForLoanDisb, mvarLoanRecPrinciple, mvarLoanRecCharges, mvarLoanRecInterest, mvarLoanRecPenal, mvarLoanDuePrinciple, mvarLoanDueInterest, mvarLoanDueCharges, mvarLoanDuePenal, 0, mvarTrnDate, mvarAuto, TransProcessEnum.Autho, Me.LoanDueSilentInterest, Me.LoanDueSilentPenal, 0, Me.InsuranceChg)
+                blnReturnedValue = objTrans.MakeEntryInTrnLoanDetails(mvarBranchCode, mvarAcNo, mvarAmount - mvarClearBalanceForLoanDisb, servicechgAmount - mvarClearBalanceForLoanDisb, mvarLoanRecPrinciple, mvarLoanRecCharges, mvarLoanRecInterest, mvarLoanRecPenal, mvarLoanDuePrinciple, mvarLoanDueInterest, mvarLoanDueCharges, mvarLoanDuePenal, 0, mvarTrnDate, mvarAuto, TransProcessEnum.Authorisation, Me.LoanDueSilentInterest, Me.LoanDueSilentPenal, 0, Me.InsuranceChg)
 
 
                 ' These values come from the row before it changes and are used in every

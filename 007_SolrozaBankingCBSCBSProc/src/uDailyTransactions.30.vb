@@ -136,7 +136,7 @@ Partial Public Class uDailyTransactions
                             bResult = objTrans.MakeEntryInTrnLoanDetails(mvarBranchCode, mvarAcNo, mvarAmount, 0, 0, _
                                                                                    curTotCharges, curTotInterestPayable, curTotPenalPayable, 0, _
                                                                                    curTotInterestDue, curTotChargesDue, curTotPenalDue, _
-                                                                                   0, mvarTrnDate, mvarAuto, TransProcessEnum.AuthoriseProcess)
+                                                                                   0, mvarTrnDate, mvarAuto, TransProcessEnum.Authorisation)
 
                         End If
                         ' A concession ends here. The loan row is written back below without
@@ -268,7 +268,7 @@ Partial Public Class uDailyTransactions
                                 ' RecPrinciple was reduced for this bank.
                                 bResult = objTrans.MakeEntryInTrnLoanDetails(mvarBranchCode, mvarAcNo, mvarAmount, curTotPrincPayable, -(curTotPrincDue + curTotCharges + curTotInterestPayable + curTotPenalPayable), _
                                                0, 0, 0, 0, 0, 0, 0, 0, _
-                                               mvarTrnDate, mvarAuto, TransProcessEnum.AuthoriseProcess)
+                                               mvarTrnDate, mvarAuto, TransProcessEnum.Authorisation)
                             End If
 
                         Else        'Repayment Case
@@ -276,7 +276,7 @@ Partial Public Class uDailyTransactions
                             ' banks. Principal payable is nonzero only for a disbursement.
                             bResult = objTrans.MakeEntryInTrnLoanDetails(mvarBranchCode, mvarAcNo, mvarAmount, curTotPrincPayable, mvarLoanRecPrinciple, mvarLoanRecCharges, _
                                                                               mvarLoanRecInterest, mvarLoanRecPenal, 0, 0, 0, 0, 0, mvarTrnDate, mvarAuto, _
-                                                                              TransProcessEnum.AuthoriseProcess)
+                                                                              TransProcessEnum.Authorisation)
 
                         End If
                     End If

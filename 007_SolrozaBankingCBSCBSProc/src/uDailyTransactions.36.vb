@@ -163,14 +163,14 @@ Partial Public Class uDailyTransactions
                         Me.mvarStatus = 0
                         Me.mvarAuthorised = 0
 
-                        Me.TrnProcessType = TransProcessEnum.Transaction_Entry
+                        Me.TrnProcessType = TransProcessEnum.Entry
                         ' An authorised call posts the entries as already authorised and system
                         ' generated. Otherwise they are entered unauthorised for later
                         ' authorisation.
                         If pIsAuthorised = True Then
                             Me.mvarSystemGenerated = 1
                             Me.mvarAuthorised = 1
-                            Me.TrnProcessType = TransProcessEnum.Transaction_Authorisation
+                            Me.TrnProcessType = TransProcessEnum.Authorisation
                         End If
 
                         Me.mvarCurrencyCode = pCurrencyCode
@@ -346,11 +346,11 @@ Partial Public Class uDailyTransactions
                         Me.mvarStatus = 0
                         Me.mvarAuthorised = 0
 
-                        Me.TrnProcessType = TransProcessEnum.Transaction_Entry
+                        Me.TrnProcessType = TransProcessEnum.Entry
                         If pIsAuthorised = True Then
                             Me.mvarSystemGenerated = 1
                             Me.mvarAuthorised = 1
-                            Me.TrnProcessType = TransProcessEnum.Transaction_Authorisation
+                            Me.TrnProcessType = TransProcessEnum.Authorisation
                         End If
 
                         Me.mvarCurrencyCode = pCurrencyCode
@@ -530,7 +530,7 @@ Partial Public Class uDailyTransactions
                                     ' These two entries are always posted as authorised and system
                                     ' generated, whatever pIsAuthorised was. This is also why
                                     ' TrnProcessType is set again after it was restored.
-                                    Me.TrnProcessType = TransProcessEnum.Transaction_Authorisation
+                                    Me.TrnProcessType = TransProcessEnum.Authorisation
                                     Me.mvarSystemGenerated = 1
                                     If InsertUpdateRecord(DataUpdateEnum.Insert) = True Then
                                         '4.2.2.ii Retrieve Branch Ac No for Branch Ho Ac No and Ac Branch. = RFI Account.
@@ -552,7 +552,7 @@ Partial Public Class uDailyTransactions
                                         Me.mvarVoucherType = VoucherTypesEnum.Cash
                                         Me.mvarVoucherTakenFrom = pOrgVchTakenFrom
 
-                                        Me.TrnProcessType = TransProcessEnum.Transaction_Authorisation
+                                        Me.TrnProcessType = TransProcessEnum.Authorisation
                                         Me.mvarSystemGenerated = 1
                                         ' The result of this last insert is not checked and does
                                         ' not change the return value.

@@ -116,7 +116,7 @@ Partial Public Class uDailyTransactions
                     .CurrencyCode = CurrencyCode
                     .InsertUpdateRecord(UpdateMode)
                 End With
-            ElseIf TrnProcessType = TransProcessEnum.TransDeletion Then
+            ElseIf TrnProcessType = TransProcessEnum.Deletion Then
                 DeletePointerTrans(TDBatchNumber, TrnDate, BranchCode, mvarTransactionCode)
             End If
         Catch ex As Exception

@@ -99,7 +99,7 @@ IsValidErr:
 
 		Try
 			isValidGeneral = True
-			If TrnProcessType = Enums.EnumClass.TransProcessEnum.cNotSet Then
+			If TrnProcessType = Enums.EnumClass.TransProcessEnum.NotSet Then
 				isValidGeneral = False
 				ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0002") & "|"
 			End If
@@ -145,14 +145,14 @@ IsValidErr:
 
 			' IsPANNoReqd is only ever set to True here and is not cleared by this method.
 			If CrDr = Enums.EnumClass.TransactionNatureEnum.Cash And VoucherType = Enums.EnumClass.VoucherTypesEnum.cCRVoucher Then
-				If TrnProcessType = Enums.EnumClass.TransProcessEnum.cEntered Then
+				If TrnProcessType = Enums.EnumClass.TransProcessEnum.Entry Then
 					If objBankParameters.PANNoRequired = Enums.EnumClass.YesNoEnum.Yes Then
 						IsPANNoReqd = True
 					End If
 				End If
 			End If
 			' The bank-wide system lock blocks only reversals.
-			If TrnProcessType = Enums.EnumClass.TransProcessEnum.cReversed Then
+			If TrnProcessType = Enums.EnumClass.TransProcessEnum.Reversal Then
 				If objBankParameters.SystemLock = 1 Then
 					ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0013")
 					isValidGeneral = False

@@ -50,7 +50,7 @@ Partial Public Class uDailyTransactions
             If Trim(mvarTokenID) <> "" Then
                 ' Tokens are checked for duplicates only when adding. They are not checked if the
                 ' token equals the one already held.
-                If TrnProcessType = TransProcessEnum.gAdd Then
+                If TrnProcessType = TransProcessEnum.Add Then
                     If OldTokenNumber <> TokenID Then
                         If IsTokenInTrn() Then
                             IsValidMain = False
@@ -341,7 +341,7 @@ Partial Public Class uDailyTransactions
                         Case ChequeBookStatusEnum.gChqIssued
                             ' An issued cheque is rejected except when the transaction is being
                             ' deleted.
-                            If TrnProcessType <> TransProcessEnum.gDelete Then
+                            If TrnProcessType <> TransProcessEnum.Deletion Then
                                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0119") & "|"
                                 IsValidChequeNumber = False
                             End If
@@ -399,8 +399,8 @@ Partial Public Class uDailyTransactions
             End If
             ' The duplicate cheque check runs only when adding or editing, and only when the
             ' number differs from the stored one.
-            If (TrnProcessType = TransProcessEnum.gAdd Or _
-                 TrnProcessType = TransProcessEnum.gEdit) And _
+            If (TrnProcessType = TransProcessEnum.Add Or _
+                 TrnProcessType = TransProcessEnum.Modification) And _
                 OldChequeNumber <> ChequeNumber Then
                 If IsChequeInTransaction(AcNo, ChequeNumber) Then
                     IsValidChequeNumber = False
@@ -489,7 +489,7 @@ Exit_IsValidChequeNumber:
                 End If
             End If
             'PAN Number is required
-            If CrDr = TransactionNatureEnum.Debit And VoucherType = VoucherTypesEnum.gVchGenericVoucher And TrnProcessType = TransProcessEnum.gAdd And Accounts.BaseType <> BaseTypeEnum.GeneralLedgerAccount Then
+            If CrDr = TransactionNatureEnum.Debit And VoucherType = VoucherTypesEnum.gVchGenericVoucher And TrnProcessType = TransProcessEnum.Add And Accounts.BaseType <> BaseTypeEnum.GeneralLedgerAccount Then
                 If IsPANNoReqd = True Then
                     ' The threshold includes the limit itself. With a limit of 50000, an amount of
                     ' exactly 50000 needs a PAN. When IsPANNoReqd is True, a missing PAN is an

@@ -840,8 +840,8 @@ Public Class dAuthorisation : Inherits DataCommon
 
                     End If
 
-                Case EnumClass.AuthoIDEnum.StandingInstructionAutho, EnumClass.AuthoIDEnum.StandingInstructionCancellationAutho
-                    If AuthoId = EnumClass.AuthoIDEnum.StandingInstructionAutho Then
+                Case EnumClass.AuthoIDEnum.StandingInstructionAdd, EnumClass.AuthoIDEnum.StandingInstructionCancellationAutho
+                    If AuthoId = EnumClass.AuthoIDEnum.StandingInstructionAdd Then
                         ' Standing instructions at authorised 1 or 3 wait for approval. Authorised
                         ' 2 waits for cancellation approval.
                         strQuery = "select s.code,s.sidate,s.amount,u.alphacode as opr,s.operator " & _
@@ -934,7 +934,7 @@ Public Class dAuthorisation : Inherits DataCommon
 
                     strQuery = strQuery & " order by c.callingcode,a.occno "
 
-                Case EnumClass.AuthoIDEnum.OCBCReceiveAutho
+                Case EnumClass.AuthoIDEnum.OCCOBCReceipt
                     strQuery = "select distinct a.batchno " & _
                                 ",a.receiveamount, " & _
                                 " a.sendingbranchname " & _
@@ -1164,11 +1164,11 @@ Public Class dAuthorisation : Inherits DataCommon
                                " and a.branchcode = " & BranchID & strSectionWise & _
                                " group by BatchNo,b.name ,u.alphacode ,receiveby order by BatchNo "
 
-                Case EnumClass.AuthoIDEnum.LienAutho
+                Case EnumClass.AuthoIDEnum.LienNoting
                     ' Lien noting waits at indicator 0 and lien cancellation at indicator 9, both
                     ' with a nonzero authorised flag.
                     strQuery = "select l.auto,a.acno,a.name,l.depositnumber,l.amount,u.alphacode,l.authorised from lien l,accounts a,users u where a.acno=l.acno and l.notingopr=u.code and l.indicator=0 and l.authorised<>0 and l.branchcode=" & BranchID & strSectionWise & " order by l.auto"
-                Case EnumClass.AuthoIDEnum.LienCancellationAuthoNo
+                Case EnumClass.AuthoIDEnum.LienRelease
                     strQuery = "select l.auto,a.acno,a.name,l.depositnumber,l.amount,u.alphacode from lien l,accounts a,users u where a.acno=l.acno and l.cancelopr=u.code and l.indicator=9 and l.authorised<>0 and l.branchcode=" & BranchID & strSectionWise & " order by l.auto"
                 Case EnumClass.AuthoIDEnum.HBLFIVLSuretingEntry
                     strQuery = "select c.code,c.name,s.amount,u.alphacode as opr from suretymaster s,customer c,users u where s.custno=c.code and s.authorised=1 and " & GetIsNullForSQL() & "(s.status,0)=0 and s.operator=u.code and s.branchcode=" & BranchID & strSectionWise
@@ -1276,7 +1276,7 @@ Public Class dAuthorisation : Inherits DataCommon
 
                 ' Limits are listed only on accounts with processover 1 whose own authorised flag
                 ' is 0 or null. Accounts still at authorised 1 appear in the account list instead.
-                Case EnumClass.AuthoIDEnum.LimitAutho
+                Case EnumClass.AuthoIDEnum.LimitAuthorisation
                     strQuery = "select l.acno,a.name,l.limitnumber,l.amount,u.alphacode" & _
                                " from limitaccount l,accounts a,users u" & _
                                " where l.acno=a.acno and l.operator=u.code and l.authorised=1" & _

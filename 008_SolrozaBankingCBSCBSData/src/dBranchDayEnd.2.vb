@@ -61,18 +61,18 @@ Partial Public Class dBranchDayEnd
             If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " Cashier vouchers^" & TranType.TransferFromCashier & "|"
 
             '''' Get List of account Unautho Vouchers
-            TotUnAutho = AccountsUnAuthoVouchers(BranchID, AuthoIDEnum.accountopen)
+            TotUnAutho = AccountsUnAuthoVouchers(BranchID, AuthoIDEnum.AccountOpening)
             ' The same helper serves both account kinds, and the AuthoIDEnum argument picks which
             ' pending kind is counted.
-            If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " New Account(s) Opened^" & AuthoIDEnum.accountopen & "|"
-            TotUnAutho = AccountsUnAuthoVouchers(BranchID, AuthoIDEnum.accountcorrection)
-            If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " Account(s) Corrected^" & AuthoIDEnum.accountcorrection & "|"
+            If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " New Account(s) Opened^" & AuthoIDEnum.AccountOpening & "|"
+            TotUnAutho = AccountsUnAuthoVouchers(BranchID, AuthoIDEnum.AccountCorrectionAutho)
+            If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " Account(s) Corrected^" & AuthoIDEnum.AccountCorrectionAutho & "|"
 
             '''' Get List of Customer Unautho Vouchers
             TotUnAutho = CustomersUnAuthoVouchers(BranchID, AuthoIDEnum.customeropen)
             If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " New Customer(s) Opened^" & AuthoIDEnum.customeropen & "|"
-            TotUnAutho = CustomersUnAuthoVouchers(BranchID, AuthoIDEnum.customercorrection)
-            If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " Customer Correction^" & AuthoIDEnum.customercorrection & "|"
+            TotUnAutho = CustomersUnAuthoVouchers(BranchID, AuthoIDEnum.CustomerCorrectionAutho)
+            If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " Customer Correction^" & AuthoIDEnum.CustomerCorrectionAutho & "|"
 
             '''' Get List of Unautho ChequeBook Issue and Delete
             TotUnAutho = ChequeBookUnAuthoVouchers(BranchID, AuthoIDEnum.chequebookIssue)
@@ -89,8 +89,8 @@ Partial Public Class dBranchDayEnd
             '''' Get List of Unautho Limit Instructions
             TotUnAutho = LimitAddCorrUnAuthoVouchers(BranchID, AuthoIDEnum.NewLimitSanctioned)
             If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " New Limit(s)^" & AuthoIDEnum.NewLimitSanctioned & "|"
-            TotUnAutho = LimitAddCorrUnAuthoVouchers(BranchID, AuthoIDEnum.LimitCorrection)
-            If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " Limit(s) Corrected^" & AuthoIDEnum.LimitCorrection & "|"
+            TotUnAutho = LimitAddCorrUnAuthoVouchers(BranchID, AuthoIDEnum.LimitCorrectionAutho)
+            If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " Limit(s) Corrected^" & AuthoIDEnum.LimitCorrectionAutho & "|"
 
             '''' Get List of Unautho Lien Noting and Lien Corr
             TotUnAutho = LienNotingCancelUnAuthoVouchers(BranchID, AuthoIDEnum.LienNoting)
@@ -103,9 +103,9 @@ Partial Public Class dBranchDayEnd
 
             If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " New Standing Inst entries^" & AuthoIDEnum.StandingInstructionAdd & "|"
 
-            TotUnAutho = StandingInstrUnAuthoVouchers(BranchID, AuthoIDEnum.standingInstructionCorDel)
+            TotUnAutho = StandingInstrUnAuthoVouchers(BranchID, AuthoIDEnum.StandingInstructionCancellationAutho)
 
-            If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " Standing Inst Corr/Del entries^" & AuthoIDEnum.standingInstructionCorDel & "|"
+            If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " Standing Inst Corr/Del entries^" & AuthoIDEnum.StandingInstructionCancellationAutho & "|"
 
 
             '''' Get List of Unautho OCC Booking and Purchase Status
@@ -115,30 +115,30 @@ Partial Public Class dBranchDayEnd
             If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " OCC Purchased entries^" & AuthoIDEnum.OCCPurchase & "|"
 
             '''' Get List of Unautho OBC Booking and Purchase Discount Status
-            TotUnAutho = OBCBkPurchDiscUnAuthoVouchers(BranchID, AuthoIDEnum.OBCBooking)
-            If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " OBC Booking entries^" & AuthoIDEnum.OBCBooking & "|"
+            TotUnAutho = OBCBkPurchDiscUnAuthoVouchers(BranchID, AuthoIDEnum.OBCEntryAuthorise)
+            If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " OBC Booking entries^" & AuthoIDEnum.OBCEntryAuthorise & "|"
             TotUnAutho = OBCBkPurchDiscUnAuthoVouchers(BranchID, AuthoIDEnum.OBCPurchase)
             If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " OBC Purchased entries^" & AuthoIDEnum.OBCPurchase & "|"
-            TotUnAutho = OBCBkPurchDiscUnAuthoVouchers(BranchID, AuthoIDEnum.OBCDiscount)
-            If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " OBC Discounted entries^" & AuthoIDEnum.OBCDiscount & "|"
+            TotUnAutho = OBCBkPurchDiscUnAuthoVouchers(BranchID, AuthoIDEnum.OBCDiscountAuthorise)
+            If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " OBC Discounted entries^" & AuthoIDEnum.OBCDiscountAuthorise & "|"
 
             '''' Get List of Unautho OCC/OBC Receive Status
             TotUnAutho = OCCOBCReceiveUnAuthoVouchers(BranchID, AuthoIDEnum.OCCOBCReceipt)
             If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " OCC/OBC Receipt entries^" & AuthoIDEnum.OCCOBCReceipt & "|"
 
             '''' Get List of Unautho ICC Bkg Cancel and ICC Discount
-            TotUnAutho = ICCBkgCancelUnAuthoVouchers(BranchID, AuthoIDEnum.ICCBooking)
-            If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " ICC Booking entries^" & AuthoIDEnum.ICCBooking & "|"
-            TotUnAutho = ICCBkgCancelUnAuthoVouchers(BranchID, AuthoIDEnum.ICCCancel)
-            If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " ICC Cancelled entries^" & AuthoIDEnum.ICCCancel & "|"
+            TotUnAutho = ICCBkgCancelUnAuthoVouchers(BranchID, AuthoIDEnum.ICCEntryAuthorise)
+            If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " ICC Booking entries^" & AuthoIDEnum.ICCEntryAuthorise & "|"
+            TotUnAutho = ICCBkgCancelUnAuthoVouchers(BranchID, AuthoIDEnum.ICCChequeCancellationAuthorise)
+            If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " ICC Cancelled entries^" & AuthoIDEnum.ICCChequeCancellationAuthorise & "|"
 
             '''' Get List of Unautho IBC Bkg Cancel Receive and DD/MT Issue
-            TotUnAutho = IBCBkgCancelRcvUnAuthoVouchers(BranchID, AuthoIDEnum.IBCBooking)
-            If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " IBC Booking entries^" & AuthoIDEnum.IBCBooking & "|"
-            TotUnAutho = IBCBkgCancelRcvUnAuthoVouchers(BranchID, AuthoIDEnum.IBCCancel)
-            If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " IBC Cancelled entries^" & AuthoIDEnum.IBCCancel & "|"
-            TotUnAutho = IBCBkgCancelRcvUnAuthoVouchers(BranchID, AuthoIDEnum.IBCReceipt)
-            If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " IBC Chq Recd entries^" & AuthoIDEnum.IBCReceipt & "|"
+            TotUnAutho = IBCBkgCancelRcvUnAuthoVouchers(BranchID, AuthoIDEnum.IBCEntryAuthorise)
+            If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " IBC Booking entries^" & AuthoIDEnum.IBCEntryAuthorise & "|"
+            TotUnAutho = IBCBkgCancelRcvUnAuthoVouchers(BranchID, AuthoIDEnum.IBCChequeCancellationAuthorise)
+            If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " IBC Cancelled entries^" & AuthoIDEnum.IBCChequeCancellationAuthorise & "|"
+            TotUnAutho = IBCBkgCancelRcvUnAuthoVouchers(BranchID, AuthoIDEnum.IBCChequeReceivedAuthorise)
+            If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " IBC Chq Recd entries^" & AuthoIDEnum.IBCChequeReceivedAuthorise & "|"
 
             '''' Get List of Unautho ICC/IBC Remittance Counts
             TotUnAutho = ICCIBCRemitUnAuthoVouchers(BranchID)

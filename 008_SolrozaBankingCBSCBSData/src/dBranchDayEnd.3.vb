@@ -234,7 +234,7 @@ Partial Public Class dBranchDayEnd
         Try
             ' Only these two types are handled. Any other type returns the default 0.
             Select Case iChqBkTp
-                Case Enums.EnumClass.AuthoIDEnum.AL_CheckBookIssue
+                Case Enums.EnumClass.AuthoIDEnum.chequebookIssue
                     ChequeBookUnAuthoVouchers = udtdChequeBook.GetUnAuthorisedListForDayEnd(BranchID, iChqBkTp)
 
                 Case Enums.EnumClass.AuthoIDEnum.AL_INWARD_CLEARING_STOP_CHEQUE

@@ -56,7 +56,7 @@ Public Class dCallBackAccountHistory
             ' other value builds a statement.
             If pAuthoId = EnumClass.AuthoIDEnum.CallBackAccount Then
                 gsSQl = "Update AccountMaster Set CallBackStatus=1 Where Acno=" & pAcno
-            ElseIf pAuthoId = EnumClass.AuthoIDEnum.UnMarkCallBackAccount Then
+            ElseIf pAuthoId = EnumClass.AuthoIDEnum.CallBackAccountUnMark Then
                 gsSQl = "Update AccountMaster Set CallBackStatus=0 Where Acno=" & pAcno
             End If
             ExecuteQuery(gsSQl, True, CShort(180))

@@ -220,7 +220,7 @@ NoInter:
                     .dlyStatus = 0
                     .dlyAuthorised = Enums.EnumClass.AuthorisedEnum.Authorised
                     .dlyFundsTrf = Enums.EnumClass.FundsTrfTransEnum.IsFundTrfTransaction
-                    .dlyTrnProcessType = Enums.EnumClass.TransProcessEnum.AutoTransaction
+                    .dlyTrnProcessType = Enums.EnumClass.TransProcessEnum.AutomaticTransaction
                     If Proc_InsertDailyTrans_SP(pobjDB, cnSP, tnSP) = False Then
                         tnSP.Rollback()
                         pobjDB.ErrorStr = pobjDB.ErrorStr & " Error While Inter Branch HO A/c Voucher"
@@ -284,7 +284,7 @@ NoInter:
                     .dlyChequeNo = lngPartyChequeNumber
                     .dlyDepositNumber = 0
                     .dlyFundsTrf = Enums.EnumClass.FundsTrfTransEnum.IsFundTrfTransaction
-                    .dlyTrnProcessType = Enums.EnumClass.TransProcessEnum.AutoTransaction
+                    .dlyTrnProcessType = Enums.EnumClass.TransProcessEnum.AutomaticTransaction
 
                     If Proc_InsertDailyTrans_SP(pobjDB, cnSP, tnSP) = False Then
                         tnSP.Rollback()

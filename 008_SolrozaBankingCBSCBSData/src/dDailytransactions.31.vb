@@ -579,7 +579,7 @@ SkipHoBranch:
                     .dlyStatus = 0
                     .dlyAuthorised = 1
                     .dlyFundsTrf = 1
-                    .dlyTrnProcessType = TransProcessEnum.Clearing
+                    .dlyTrnProcessType = TransProcessEnum.ClearingTransaction
                     If gBranchCode(.ATMAccountNumber) <> 9999 Then
                         .dlyParticulars = strParticulars & "-" & curAcno.ToString
                     End If
@@ -718,7 +718,7 @@ SkipHoBranch:
                     .dlyChequeNo = LngChequeNumber
                     .dlyDepositNumber = 0
                     .dlyFundsTrf = 1
-                    .dlyTrnProcessType = TransProcessEnum.Clearing
+                    .dlyTrnProcessType = TransProcessEnum.ClearingTransaction
                     .dlySystemGenerated = 1
 
                     If gBranchCode(.ATMAccountNumber) <> 9999 Then
@@ -773,7 +773,7 @@ SkipHoBranch:
                         .dlyStatus = 0
                         .dlyAuthorised = 1
                         .dlyFundsTrf = 1
-                        .dlyTrnProcessType = TransProcessEnum.Clearing
+                        .dlyTrnProcessType = TransProcessEnum.ClearingTransaction
                         .dlySystemGenerated = 1
                         If gBranchCode(.ATMAccountNumber) <> 9999 Then
                             .dlyParticulars = strParticulars & "-" & curAcno.ToString
@@ -818,7 +818,7 @@ SkipHoBranch:
                         .dlyStatus = 0
                         .dlyAuthorised = 1
                         .dlyFundsTrf = 1
-                        .dlyTrnProcessType = TransProcessEnum.Clearing
+                        .dlyTrnProcessType = TransProcessEnum.ClearingTransaction
                         .dlySystemGenerated = 1
                         If gBranchCode(.ATMAccountNumber) <> 9999 Then
                             .dlyParticulars = strParticulars & "-" & .ATMAccountNumber.ToString
@@ -944,7 +944,7 @@ SkipHOBranch1:
                         .dlyStatus = 0
                         .dlyAuthorised = 1
                         .dlyFundsTrf = 1
-                        .dlyTrnProcessType = TransProcessEnum.Clearing
+                        .dlyTrnProcessType = TransProcessEnum.ClearingTransaction
 
                         If DBType = DataBaseTypeEnum.Oracle And Val(dtBranchParam.Rows(0).Item("offlinemode").ToString) = 2 Then
                             If Proc_InsertOfflineTrans_SP(pobjDB, cnMain, tnMain) = False Then
@@ -1148,7 +1148,7 @@ SkipHOBranch1:
                         .dlyChequeNo = LngChequeNumber
                         .dlyDepositNumber = 0
                         .dlyFundsTrf = 1
-                        .dlyTrnProcessType = TransProcessEnum.Clearing
+                        .dlyTrnProcessType = TransProcessEnum.ClearingTransaction
                         .dlySystemGenerated = 1
 
                         If Proc_InsertDailyTrans_SP(pobjDB, cnMain, tnMain) = False Then
@@ -1203,7 +1203,7 @@ SkipHOBranch1:
                             .dlyStatus = 0
                             .dlyAuthorised = 1
                             .dlyFundsTrf = 1
-                            .dlyTrnProcessType = TransProcessEnum.Clearing
+                            .dlyTrnProcessType = TransProcessEnum.ClearingTransaction
                             .dlySystemGenerated = 1
                             If Proc_InsertDailyTrans_SP(pobjDB, cnMain, tnMain) = False Then
                                 Try
@@ -1251,7 +1251,7 @@ SkipHOBranch1:
                             .dlyStatus = 0
                             .dlyAuthorised = 1
                             .dlyFundsTrf = 1
-                            .dlyTrnProcessType = TransProcessEnum.Clearing
+                            .dlyTrnProcessType = TransProcessEnum.ClearingTransaction
                             .dlySystemGenerated = 1
 
                             If Proc_InsertDailyTrans_SP(pobjDB, cnMain, tnMain) = False Then
@@ -1505,7 +1505,7 @@ SkipHoBranchTransactions:
             ' dlyTrnProcessType is whatever the last leg left; every HO leg sets it to
             ' Clearing.
             If (Val(dtBranchParam.Rows(0).Item("offlinemode").ToString) = 2 And pobjDB.IsOfflineToOnline = 1) Then
-            ElseIf pobjDB.dlyTrnProcessType = TransProcessEnum.Clearing AndAlso _
+            ElseIf pobjDB.dlyTrnProcessType = TransProcessEnum.ClearingTransaction AndAlso _
                    (pobjDB.dlyVoucherTakenFrom <> VoucherTakenFromEnum.CI Or pobjDB.dlyVoucherTakenFrom = VoucherTakenFromEnum.CI And TrnTypeUI > 3) AndAlso _
                    gAccountType(curAcno) > 2 AndAlso intTrnTypeID < 26 Then
                 Dim alertDate As Date = Now

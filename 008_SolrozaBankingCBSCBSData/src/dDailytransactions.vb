@@ -585,7 +585,7 @@ Partial Public Class dDailytransactions
     Public Shared Function SignedBalanceAmount(ByVal pCrDr As Short, ByVal pAmount As Decimal, ByVal pTrnProcessType As EnumClass.TransProcessEnum) As Decimal
         Dim amt As Decimal = pAmount
         If pCrDr > 3 Then amt = -amt
-        If pTrnProcessType = EnumClass.TransProcessEnum.TransDeletion Or pTrnProcessType = EnumClass.TransProcessEnum.UpdateDelete Then amt = -amt
+        If pTrnProcessType = EnumClass.TransProcessEnum.Deletion Or pTrnProcessType = EnumClass.TransProcessEnum.Deletion Then amt = -amt
         Return amt
     End Function
 

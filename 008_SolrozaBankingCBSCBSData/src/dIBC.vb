@@ -94,13 +94,13 @@ Public Class dIBC
         Try
             Dim lRet As DataTable
             Dim sSql As String = ""
-            If pListFor = AuthoIDEnum.AuthoIBCCharges Then
+            If pListFor = AuthoIDEnum.IBCEntryAuthorise Then
                 sSql = "select count(*) from ibc i where " & GetIsNullForSQL() & "(i.isbookingauthorised,0)=0 and i.status<> 9 and i.branchcode = " & pBranchId
-            ElseIf pListFor = AuthoIDEnum.AuthoIBCRelease Then
+            ElseIf pListFor = AuthoIDEnum.IBCChequeReceivedAuthorise Then
                 sSql = "select count(*) from ibc i where " & GetIsNullForSQL() & "(i.bookingauthorised,0)=0 and i.status<> 9 and " _
                         & GetIsNullForSQL() & "(i.ischqreceived,0) = 1 and " _
                         & GetIsNullForSQL() & "(i.ischqreceivedauthorised,0) = 0 and i.branchcode = " & pBranchId
-            ElseIf pListFor = AuthoIDEnum.AuthoIBCCancel Then
+            ElseIf pListFor = AuthoIDEnum.IBCChequeCancellationAuthorise Then
                 ' Only this count includes status 9 rows, and only those with the cancel flag set.
                 sSql = "select count(*) from ibc i where " & GetIsNullForSQL() & "(i.status,0)=9 and " & GetIsNullForSQL() & "(i.isChqCanceled,0) = 1 and i.branchcode = " & pBranchId
             End If

@@ -110,12 +110,12 @@ Public Class dICC
     Public Function GetUnAuthoList(ByVal pListFor As EnumClass.AuthoIDEnum, ByVal pBranchId As Integer) As Integer
         Try
             Dim sSql As String = ""
-            If pListFor = EnumClass.AuthoIDEnum.ICCBooking Then
+            If pListFor = EnumClass.AuthoIDEnum.ICCEntryAuthorise Then
                 ' The null function is applied as (column,0), so a null flag counts as 0.
                 sSql = "select count(*) from icc i where " & GetIsNullForSQL() & "(i.isbookingauthorised,0)=0 and " & GetIsNullForSQL() & "(i.iccindicator,0) <>9 and i.branchcode = " & pBranchId
 
 
-            ElseIf pListFor = EnumClass.AuthoIDEnum.ICCCheckCancel Then
+            ElseIf pListFor = EnumClass.AuthoIDEnum.ICCChequeCancellationAuthorise Then
                 sSql = "select count(*) from icc  i where " & GetIsNullForSQL() & "(i.ischqcanceled,0) = 1 and " & GetIsNullForSQL() & "(i.isChqCanceledAuthorised,0)=0 and i.branchcode = " & pBranchId
 
             End If

@@ -211,9 +211,9 @@ Public Class dLien
             sCmdStr = "select count(*) as reccount from Lien where authorised<>0 and branchcode=" & lgBranchId
             ' Any other enum value adds no indicator filter and counts every matching row. A count
             ' of zero falls through to the Integer default of 0.
-            If (iAuthoLien = AuthoIDEnum.LienAutho) Then
+            If (iAuthoLien = AuthoIDEnum.LienNoting) Then
                 sCmdStr = sCmdStr & " and indicator=0"
-            ElseIf (iAuthoLien = AuthoIDEnum.LienCancelAutho) Then
+            ElseIf (iAuthoLien = AuthoIDEnum.LienRelease) Then
                 ' A NULL cancelopr is turned into 0 and so is not counted.
                 sCmdStr = sCmdStr & " and indicator=9 and " & GetIsNullForSQL() & "(cancelopr,0) <> 0"
             End If

@@ -755,7 +755,7 @@ Public Class dOCCOBCReceive
         Try
             Dim SqlStr As String = ""
             Dim rsList As DataTable
-            If pListFor = AuthoIDEnum.OCCOBC_RECEIVE Then
+            If pListFor = AuthoIDEnum.OCCOBCReceipt Then
                 ' This counts distinct batches, not rows. For example, 5 unauthorised receipts
                 ' spread over 2 batches give 2. Status 9 rows are excluded, and a null status
                 ' counts as 0.

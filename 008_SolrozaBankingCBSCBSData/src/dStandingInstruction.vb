@@ -148,9 +148,9 @@ Public Class dStandingInstruction
             lsSql = "select count(*) from StandingInstruction where branchcode=" & lgBranchId
             ' Authorised = 1 counts pending new instructions and authorised = 2 counts pending
             ' deletions. Any other enum value counts every instruction of the branch.
-            If iAuthoSI = EnumClass.AuthoIDEnum.AuthoStandingInstruction Then
+            If iAuthoSI = EnumClass.AuthoIDEnum.StandingInstructionAdd Then
                 lsSql = lsSql & " and authorised=1 and indicator<>9"
-            ElseIf iAuthoSI = EnumClass.AuthoIDEnum.AuthoStandingInstructionDelete Then
+            ElseIf iAuthoSI = EnumClass.AuthoIDEnum.StandingInstructionCancellationAutho Then
                 lsSql = lsSql & " and authorised=2"
             End If
             rsTemp = OpenDataTable(lsSql, TableName)

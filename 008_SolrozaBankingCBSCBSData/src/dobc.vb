@@ -195,16 +195,16 @@ Public Class dobc
 
         Try
             sSelQuery = ""
-            If pListFor = AuthoIDEnum.DayBookAutho Then
+            If pListFor = AuthoIDEnum.OBCEntryAuthorise Then
                 ' Each count is limited to one branch, and status 9 bills are never counted. A
                 ' NULL status counts as 0, so it is included.
                 sSelQuery = " Select Count(*) from obc a  where a.entryauthorised = 0  and " & GetIsNullForSQL() & "(a.status,0) <> 9" & " and a.branchcode= " & pBranchId
-            ElseIf pListFor = AuthoIDEnum.PurchaseAutho Then
+            ElseIf pListFor = AuthoIDEnum.OBCPurchase Then
                 ' Purchase and discounting are treated as exclusive. A bill is counted only when
                 ' one flag is set and the other is clear, and its own authorisation flag is still
                 ' 0.
                 sSelQuery = " select count(*) from obc a where a.entryauthorised = 1 and " & GetIsNullForSQL() & "(a.status,0) <> 9 and a.isdiscounted = 0 and a.ispurchased = 1 and a.purchaseauthorised = 0" & " and a.branchcode= " & pBranchId
-            ElseIf pListFor = AuthoIDEnum.DiscountingAutho Then
+            ElseIf pListFor = AuthoIDEnum.OBCDiscountAuthorise Then
                 sSelQuery = " select count(*) from obc a where a.entryauthorised = 1 and " & GetIsNullForSQL() & "(a.status,0) <> 9 and a.ispurchased = 0 and a.isdiscounted = 1 and a.discountauthorised = 0" & " and a.branchcode= " & pBranchId
             End If
 

@@ -201,11 +201,11 @@ Public Class docc
         Try
             Dim sSqlStr As String
             sSqlStr = ""
-            If pListFor = Enums.EnumClass.AuthoIDEnum.EntryAuthorise Then
+            If pListFor = Enums.EnumClass.AuthoIDEnum.OCCBooking Then
                 ' A null status counts as 0, so unauthorised entries with no status are still
                 ' counted.
                 sSqlStr = " Select Count(*) from occ a where entryauthorised = 0 and " & GetIsNullForSQL() & "(status,0) <> 9 and " & GetIsNullForSQL() & "(status,0) <> 8 and a.branchcode= " & pBranchId
-            ElseIf pListFor = Enums.EnumClass.AuthoIDEnum.PurchaseAuthorise Then
+            ElseIf pListFor = Enums.EnumClass.AuthoIDEnum.OCCPurchase Then
                 ' Purchase authorisation counts only purchased rows that are not authorised and
                 ' not at status 9; status 8 rows are included in this count.
                 sSqlStr = " Select Count(*) from occ a where " & GetIsNullForSQL() & "(a.status,0) <> 9 and a.ispurchased = 1 and a.purchaseauthorised = 0 and a.branchcode= " & pBranchId
