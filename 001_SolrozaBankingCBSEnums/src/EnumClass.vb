@@ -4429,7 +4429,6 @@ Public Class EnumClass
         Excel
         iCBS
         CrystalFile
-        rptFile
         RptInline
         crptFileCrystalReport
         cmTrialNotProcessed
@@ -4442,7 +4441,6 @@ Public Class EnumClass
         Report
         CrystalReport2003
         PrimaryFile
-        rptExcel
         RptLayout
         RepUserId
         File
@@ -4460,7 +4458,6 @@ Public Class EnumClass
         FileTypeCrystal
         FileTypeHtml
         GrdRptFile
-        rptCrystalReport
         CBO
         REPORT_PREVIEWS
         REPORT_PRINTS
@@ -4478,10 +4475,8 @@ Public Class EnumClass
         rptFileA4PortraitFont10
         crReportFileRPT
         CSDisk
-        Crystal_Report
         RPT_File_rpt
         CrystalReportFile
-        RptFileCrystal
         clsreport
         ReportObject
         Reports
@@ -4509,7 +4504,6 @@ Public Class EnumClass
         Detail
         Summary
         LoanRegisterReports
-        rptFileRPT
         rptDesignedFile
         Clearing
         RPTNT
@@ -4520,8 +4514,6 @@ Public Class EnumClass
         cdxiRtfFormat
         Preformatted
         Keys
-        EReportFile
-        rptRPT
         DotMatrix
         GrouByHeads
         None
@@ -4530,7 +4522,6 @@ Public Class EnumClass
         RPTBankSpecific
         RPT_SELECTION
         RPT_DIALOGUEBOX
-        RptReport
         MDB
         Loan
         CrystalDB
@@ -4538,9 +4529,7 @@ Public Class EnumClass
         RTPFileType
         File_PDF
         FILE_RPT
-        CrystalReportFileType
         Std
-        PDFFile
         CBS
         Template
         CrysReport
@@ -4548,9 +4537,7 @@ Public Class EnumClass
         RPT_REP
         WITHPATH
         RPT_FILE_CRYSTAL
-        rptCrystalFile
         CRPrintingFile
-        Crystal_Report_File
         rptFileCrystalReport
         rptFile_Active
         RPTPreview
@@ -4620,176 +4607,28 @@ Public Class EnumClass
 
     Public Enum RunningNumbersEnum
         ChangeHistoryBatchID
-        CBSParameter
-        CorrectionBatchId
         BatchID
-        BatchNo
-        BatchIDCode
-        CorrectionBatch
-        nmTransactions
-        eChangeLogAuto
         BatchNumber
-        CorrectionHistBatchID
-        BatchID_Correction
-        Correction_BatchID
-        TrxBatchID
-        GenericClientCode
-        ChangeHistory
-        ChangeHistory_ChangeSeqNo
-        ChangesBatchID
-        ChangeBatch
-        BatchNumberCorrection
-        E_CorrectionBatchId
-        AccountCorrectionBatchNo
-        iMainCorrectionBatchID
-        BatchIDNumber
-        ChangeHistory_M
-        AUTOCORRECTION
-        ChangeBatchID
-        ChangeHistoryNodeslno
-        BATCH_ID
-        SingleNecessity
-        ChangeLedgerBatchID
-        Batches
-        hisTransactionNo
-        ChangeAllLogBatchId
-        EditBatchID
-        ChangeHistoryNumber
-        OthersAuto
-        cCashInTransitParameter
-        dbRemarksCode
-        AddChanges
-        chargesMaster
-        FolderNumber
         ClgScrollId
         TDBatchNumber
         InterBranchTransferBatchNo
-        CreditRatePatternLog
-        Transaction_Number
-        CustomerNumber
-        AUTO_NO
-        ChangeHistoryNo
-        EnuBatchID
-        ChangeHistoryBatch
-        pBatchID
-        BlackBox
-        NextCustomerTypeControlChgNo
-        ChangeHistoryBatchNo
-        UpdateCorrectionBatch
         CashOut
         CashIn
         SwitchOut
         SwitchIn
         Transfer
-        TDBkNo
-        DelChnlParameters
-        UniqueRunNo
-        CorrectionBathchID
-        ChangeSetNo
-        IntChangeTrailNumber
-        XChanges
         ForwardBookingID
-        Batch
-        eFxPolicyParameter
-        ChangeHistoryLevel
-        sbBatchID
-        LogOfSystemChanges
-        Correction
-        TransactionID
-        eRunChangeLog
-        dBatchID
         TokenNumber
-        HistoryNumber
-        giBatchID
-        LocalCorrectionNo
-        InsuranceActransaction
-        enuChangeHistory
-        BDCReturnsGenerated
-        CB_NEXT_SERIAL
-        JointNamesHistory
-        rBatchToken
-        LDB
-        ChangeHistory_RefNo
-        CorrectionBatchNo
-        GenerateBatchID
-        EDID
-        EODNo
-        IAuthUserID
-        HistoryChangeNo
-        msqCorrectionOperations
-        RunNumLockerParameterCorrectionBatchID
-        ChangeHistoryRunNo
-        CorrectionID
-        MobileRechargeNumber
-        NPAsubcodeMstUniqueid
-        Change_Number
-        Nominee_Details
-        ChangesHistoryId
         ScrollID
-        AuditRefNo
-        ChangeHistoryCode
-        enmAuditTrailBatchID
-        BATCHSOURCELNo
-        PPFCurrencyCode
-        PassingLevelIDValue
-        PowerOfAttorneyChangeHistory
-        runPrtDetailsTransfer
-        ChangeHistoryRef
         UTRNO_24
-        REFNO
         MoneyExchangeNumber
-        ChangesReferenceNumber
-        rnRemarkMultiple
-        BatchIDs
-        CorrectionNo
-        mBatchID
-        NextChangeHistoryISN
-        ChangeNumber
-        ChangeHistorySerialNo
-        OperationLog
-        StandingInstruction
-        AuditTrail
-        cBatchNumber
-        mtTransactioncode
-        TranNumber
-        TrialSchemeVMMaster
-        enuBatch
-        TellerCashLimit
-        Terminals
-        rnChangeHistory
         TransportMaster
-        ChangeHistorySlno
-        ChangeHistoryID
-        ChangeHistory_BatchID
-        VaultMaster
-        RunnNum_ChangeHistory
-        ChangeDetailId
-        RecordChange
-        HistoryChanges
         ChangesLogNumber
-        PK_Insurancecontrol
-        Changes
-        CLG_Scroll_ID
-        enuIBRNPstVchInTrfAcc
         RunningNumbers_CashPayIn_ScrollNumber
         RunningNumbers_CashReceipt_ScrollNumber
         RunningNumbers_DebitClearing_ScrollNumber
         RunningNumbers_CreditClearing_ScrollNumber
         RunningNumbers_Transfer_ScrollNumber
-        RunningNumbers_TD_BatchTransaction
-        CHANGE_HISTORY
-        TransNum
-        Customer
-        ScrollIDs
-        TDBatchNumbers
-        SharedTransBatchNumbers
-        BatchNumberOffline
-        Batchno_TDBatchNO
-        DayTransaction
-        Loan_Debit_GuaranteeNo
-        TDBatchNo
-        CustomerCode
-        Nominees
         LoginHistoryNo
         VoucherNo
         CustomerNo
@@ -4799,11 +4638,9 @@ Public Class EnumClass
         CRCashScroll
         DRCashScroll
         TDRateCode
-        UserNo
         PassingLevelNo
         NomineeNo
         pBuyerCode
-        pTransportCode
         GuaranteeNo
         DelChnlAccessLog
         TdRunnigReceiptNo
@@ -4814,7 +4651,6 @@ Public Class EnumClass
         NEFTUTRNO
         VirtualChequeNo
         RecPayNo
-        ChangeHistoryAutoNumber
         UserCode
     End Enum
 

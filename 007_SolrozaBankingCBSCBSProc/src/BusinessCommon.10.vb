@@ -252,7 +252,7 @@ Partial Public Class BusinessCommon
             ' field changes into one batch.
             If iCorrectionBatchID = 0 Then
                 oRunningNumbers = New bRunningNumbers
-                iCorrectionBatchID = oRunningNumbers.NextNumber(RunningNumbersEnum.CBSParameter)
+                iCorrectionBatchID = oRunningNumbers.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
                 oRunningNumbers = Nothing
             End If
             ' Changes are dated with the branch working date, not the system clock.

@@ -608,7 +608,7 @@ Public Class STaxPatterns
            Try
                ' Each call consumes a number from the running sequence, even if the caller later
                ' fails.
-               Return ObjBRunningNumbers.NextNumber(RunningNumbersEnum.CorrectionBatchId)
+               Return ObjBRunningNumbers.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
            Catch ex As Exception
                Throw LANVOVEXError(ex, "GetCorrectionBatchId", gModuleName)
            End Try

@@ -465,7 +465,7 @@ Partial Public Class bAccountCodes
             ' saves through this instance log under the same batch.
             If iBatchID = 0 Then
                 objRs = New bRunningNumbers
-                iBatchID = objRs.NextNumber(RunningNumbersEnum.BatchNo)
+                iBatchID = objRs.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
             End If
 
             ' objHist is set to Nothing in Finally. A history object the caller assigns therefore

@@ -133,7 +133,7 @@ Partial Public Class bAccountMaster
             ' batch. Set it back to 0 before an unrelated correction, or its entries join the
             ' previous batch.
             If iCorrectionBatchID = 0 Then
-                iCorrectionBatchID = objrunningNumbers.NextNumber(RunningNumbersEnum.BatchIDCode)
+                iCorrectionBatchID = objrunningNumbers.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
             End If
 
 

@@ -15,7 +15,7 @@ Partial Public Class bAccountTypeBr
         ' from the batch IDs handed out for bulk account opening.
         Dim lBrNn As New bRunningNumbers
         Try
-            GetCorrectionBatchID = lBrNn.NextNumber(RunningNumbersEnum.CorrectionBatch)
+            GetCorrectionBatchID = lBrNn.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
         Catch EX As Exception
             Throw LANVOVEXError(EX, "GetCorrectionBatchId", gModuleName)
         End Try

@@ -202,7 +202,7 @@ EventExitSub:
             objRunningNumber = New bRunningNumbers
             ' One transaction number is taken for the whole batch, so every history entry of this
             ' run shares it. It is only taken when there are rows.
-            pWorkingNumber = objRunningNumber.NextNumber(EnumClass.RunningNumbersEnum.nmTransactions)
+            pWorkingNumber = objRunningNumber.NextNumber(EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
             objRunningNumber = Nothing
 
             With rsMain

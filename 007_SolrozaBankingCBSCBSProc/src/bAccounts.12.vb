@@ -246,7 +246,7 @@ SkipIBTrnLmtRec:
                 If lCust.EBankAllowed <> pEBankAllowed Then
                     ' One change-log number is shared by every entry made in this call. It is
                     ' drawn only when the first change is found.
-                    If lChangeCtr = 0 Then lChangeCtr = New bRunningNumbers().NextNumber(RunningNumbersEnum.eChangeLogAuto)
+                    If lChangeCtr = 0 Then lChangeCtr = New bRunningNumbers().NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
                     ' The head office working date is used when no activation date was fetched,
                     ' for example outside activation or with no accounts.
                     If IsDateNull(lActDate) Then lActDate = lCust.gWorkingDateOfHO()
@@ -256,7 +256,7 @@ SkipIBTrnLmtRec:
                 End If
                 If bFromActivationMDL Then  'Make Entry in Customer-Changes Log table.
                     If pCustEMail <> lCust.EmailID Then
-                        If lChangeCtr = 0 Then lChangeCtr = New bRunningNumbers().NextNumber(RunningNumbersEnum.eChangeLogAuto)
+                        If lChangeCtr = 0 Then lChangeCtr = New bRunningNumbers().NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
                         If IsDateNull(lActDate) Then lActDate = lCust.gWorkingDateOfHO()
                         Call New bChangeHistory().AddChanges(lCust.BranchCode, lChangeCtr, "Customer", "EmailID", lCust.EmailID, _
                                          "Old EmailID : " & lCust.EmailID, pCustEMail, "New EmailID : " & pCustEMail, _
@@ -264,7 +264,7 @@ SkipIBTrnLmtRec:
                     End If
 
                     If pTransEMail <> lCust.TransEmailID Then
-                        If lChangeCtr = 0 Then lChangeCtr = New bRunningNumbers().NextNumber(RunningNumbersEnum.eChangeLogAuto)
+                        If lChangeCtr = 0 Then lChangeCtr = New bRunningNumbers().NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
                         If IsDateNull(lActDate) Then lActDate = lCust.gWorkingDateOfHO()
                         Call New bChangeHistory().AddChanges(lCust.BranchCode, lChangeCtr, "Customer", "TransEmailID", lCust.TransEmailID, _
                                          "Old TransEmailID : " & lCust.TransEmailID, pTransEMail, "New TransEmailID : " & pTransEMail, _
@@ -274,7 +274,7 @@ SkipIBTrnLmtRec:
                     ' The numbers are compared as values, so "098765" equals 98765 and leading
                     ' zeros alone log nothing.
                     If Val(pMobNo) <> lCust.CellNo1 Then
-                        If lChangeCtr = 0 Then lChangeCtr = New bRunningNumbers().NextNumber(RunningNumbersEnum.eChangeLogAuto)
+                        If lChangeCtr = 0 Then lChangeCtr = New bRunningNumbers().NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
                         If IsDateNull(lActDate) Then lActDate = lCust.gWorkingDateOfHO()
                         Call New bChangeHistory().AddChanges(lCust.BranchCode, lChangeCtr, "Customer", "CellNo1", lCust.CellNo1, _
                                          "Old CellNo1 : " & lCust.CellNo1, Val(pMobNo), "New CellNo1 : " & Val(pMobNo), _
@@ -282,7 +282,7 @@ SkipIBTrnLmtRec:
                     End If
 
                     If pProviderId <> lCust.CellProvider1 Then
-                        If lChangeCtr = 0 Then lChangeCtr = New bRunningNumbers().NextNumber(RunningNumbersEnum.eChangeLogAuto)
+                        If lChangeCtr = 0 Then lChangeCtr = New bRunningNumbers().NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
                         If IsDateNull(lActDate) Then lActDate = lCust.gWorkingDateOfHO()
                         Call New bChangeHistory().AddChanges(lCust.BranchCode, lChangeCtr, "Customer", "CellProvider1", lCust.CellProvider1, _
                                          "Old CellProvider1 : " & lCust.CellProvider1, pProviderId, "New CellProvider1 : " & pProviderId, _

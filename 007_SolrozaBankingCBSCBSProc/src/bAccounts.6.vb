@@ -326,7 +326,7 @@ Partial Public Class bAccounts
                                 If iBatchID > 0 Then
                                     InterestRates.pBatchID = iBatchID
                                 Else
-                                    InterestRates.pBatchID = New bRunningNumbers().NextNumber(RunningNumbersEnum.CorrectionHistBatchID)
+                                    InterestRates.pBatchID = New bRunningNumbers().NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
                                 End If
                                 objHist.AddChanges(BranchCode, InterestRates.pBatchID, "IntRateMaster", "StartingDate", InterestRates.StartingDate, "Old Starting Date : " & InterestRates.StartingDate, LoanDetails.FirstInstDate, "New Starting Date: " & LoanDetails.FirstInstDate, Me.AcNo, 0, CurrDate, LastCorrectionOpr, iSupervisor, 1, iAuthoNode, Convert.DBNull, InterestRates.Auto_Renamed, InterestRates.RateType, AccountOpeningProcessEnum.BulkAccountOpening, Nothing)
                             End If

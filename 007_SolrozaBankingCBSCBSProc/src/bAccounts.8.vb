@@ -403,7 +403,7 @@ Partial Public Class bAccounts : Inherits BusinessCommon : Implements IDisposabl
         Try
             Dim mybRunning As New bRunningNumbers
             Dim rType As Enums.EnumClass.RunningNumbersEnum
-            rType = Enums.EnumClass.RunningNumbersEnum.CorrectionBatch
+            rType = Enums.EnumClass.RunningNumbersEnum.ChangeHistoryBatchID
             ' CInt throws OverflowException if the running number is outside the Integer range.
             GetCorrectionBatchID = CInt(mybRunning.NextNumber(rType))
 

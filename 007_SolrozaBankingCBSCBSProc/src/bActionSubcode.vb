@@ -249,7 +249,7 @@ Public Class bActionSubcode
         Dim objRunningNumbers As New bRunningNumbers
 
         Try
-            GetCorrectionBatchID = objRunningNumbers.NextNumber(RunningNumbersEnum.BatchID_Correction)
+            GetCorrectionBatchID = objRunningNumbers.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetCorrectionBatchId", gModuleName)
 

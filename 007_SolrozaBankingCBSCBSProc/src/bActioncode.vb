@@ -257,7 +257,7 @@ Public Class bActioncode : Inherits BusinessCommon
         cRNo = New bRunningNumbers
 
         Try
-            GetCorrectionBatchID = cRNo.NextNumber(Enums.EnumClass.RunningNumbersEnum.Correction_BatchID)
+            GetCorrectionBatchID = cRNo.NextNumber(Enums.EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetCorrectionBatchId", gModuleName)
         End Try

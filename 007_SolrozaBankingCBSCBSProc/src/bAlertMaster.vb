@@ -226,7 +226,7 @@ Public Class bAlertMaster : Inherits BusinessCommon
     Private Sub RecordChanges()
         Try
             Dim wrkDate As Object = FetchWorkingDate(9999)
-            iBatchID = New bRunningNumbers().NextNumber(RunningNumbersEnum.TrxBatchID)
+            iBatchID = New bRunningNumbers().NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
             With rsMain
                 Dim BAH As New bChangeHistory
                 If GetShortValue(rsMain.Rows(0).Item("AlertType")) <> AlertType Then

@@ -105,7 +105,7 @@ Public Class bAlertParameterLang
                     Dim newbRunningNumber As New bRunningNumbers
                     Dim txnDate As Object
                     ' A running number is drawn only when a history entry is about to be written.
-                    inum = CInt(newbRunningNumber.NextNumber(EnumClass.RunningNumbersEnum.GenericClientCode))
+                    inum = CInt(newbRunningNumber.NextNumber(EnumClass.RunningNumbersEnum.ChangeHistoryBatchID))
                     '..FIND MODULE WORKING DATE AND COLLECT IT INTO txnDate
                     txnDate = FetchWorkingDate(9999)
                     Dim bChange As New bChangeHistory

@@ -232,7 +232,7 @@ Public Class bBCTTParameters
             Dim objNextNumber As New bRunningNumbers
             ' One serial is drawn for the whole save, so every field entry from this call shares
             ' it. A number is drawn even when no field differs.
-            RefSerial = objNextNumber.NextNumber(RunningNumbersEnum.ChangeHistory)
+            RefSerial = objNextNumber.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
 
             With rsMain
                 ' Nulls read as 0. Changing a null to 0 is therefore not logged, but changing a

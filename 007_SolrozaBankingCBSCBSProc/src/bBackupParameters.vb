@@ -283,7 +283,7 @@ Public Class bBackupParameters
             ' One sequence number is requested per save, before any comparison. Every entry
             ' written in this call shares it, and it is requested even when no setting
             ' differs.
-            Dim g_ScrollNo As Integer = New bRunningNumbers().NextNumber(RunningNumbersEnum.ChangeHistory_ChangeSeqNo)
+            Dim g_ScrollNo As Integer = New bRunningNumbers().NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
             Dim blnChanged As Boolean
 
             With rsMain

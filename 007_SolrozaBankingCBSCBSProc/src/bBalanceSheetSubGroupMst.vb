@@ -291,7 +291,7 @@ Public Class bBalanceSheetSubGroupMst
             Dim WorkingDate
             If CorrectedBranchCode = 0 Then CorrectedBranchCode = 9999
             WorkingDate = FetchWorkingDate(CorrectedBranchCode)
-            iBatchID = New bRunningNumbers().NextNumber(Solroza.Banking.CBS.Enums.EnumClass.RunningNumbersEnum.ChangesBatchID)
+            iBatchID = New bRunningNumbers().NextNumber(Solroza.Banking.CBS.Enums.EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
             ' A table passed in replaces rsMain and stays loaded after the call.
             If Not rsTmp Is Nothing Then rsMain = rsTmp
 

@@ -957,7 +957,7 @@ Public Class bBankCreditLine
             ' A batch number already set by the caller is reused. When it is 0, the next
             ' ChangeBatch number is drawn so every entry of this save shares it.
             If iCorrectionBatchID = 0 Then
-                iCorrectionBatchID = myRunningNumbers.NextNumber(RunningNumbersEnum.ChangeBatch)
+                iCorrectionBatchID = myRunningNumbers.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
             End If
             dtWorkingDate = FetchWorkingDate(0)
 

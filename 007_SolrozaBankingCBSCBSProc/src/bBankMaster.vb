@@ -312,7 +312,7 @@ Public Class bBankMaster
 		Dim bRunNos As New bRunningNumbers
 		
 		Try
-			GetCorrectionBatchID = bRunNos.NextNumber(EnumClass.RunningNumbersEnum.BatchNumberCorrection)
+			GetCorrectionBatchID = bRunNos.NextNumber(EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
 		Catch ex As Exception
 			Throw LANVOVEXError(ex, "GetCorrectionBatchId", gModuleName)
 		End Try

@@ -30,7 +30,7 @@ Partial Public Class bBankParameters
 			' CInt narrows the running number; a value above 2,147,483,647 raises an
 			' OverflowException, wrapped like any other failure. A fractional value is rounded to
 			' even, so 2.5 becomes 2.
-			GetCorrectionBatchID = CInt(oRunningNumbers.NextNumber(RunningNumbersEnum.E_CorrectionBatchId))
+			GetCorrectionBatchID = CInt(oRunningNumbers.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID))
 		Catch ex As Exception
 			' strMethod and g_modName go into the wrapped error to show where it came from; keep
 			' each strMethod equal to its method name.

@@ -1173,7 +1173,7 @@ Public Class bBillsControl
     Private Function GetCorrectionBatchID() As Integer
         Dim objRunningNumbers As New bRunningNumbers
         Try
-            GetCorrectionBatchID = objRunningNumbers.NextNumber(EnumClass.RunningNumbersEnum.AccountCorrectionBatchNo)
+            GetCorrectionBatchID = objRunningNumbers.NextNumber(EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetCorrectionBatchId", gModuleName)
         End Try

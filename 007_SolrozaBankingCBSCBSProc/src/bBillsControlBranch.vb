@@ -704,7 +704,7 @@ Public Class bBillsControlBranch
         Dim lRunningNum As bRunningNumbers
         lRunningNum = New bRunningNumbers
         Try
-            Return lRunningNum.NextNumber(RunningNumbersEnum.iMainCorrectionBatchID)
+            Return lRunningNum.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetCorrectionBatchId", gModuleName)
         End Try

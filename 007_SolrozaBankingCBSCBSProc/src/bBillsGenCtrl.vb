@@ -305,7 +305,7 @@ Public Class bBillsGenCtrl
     Private Function GetCorrectionBatchID() As Integer
         Dim rn As New bRunningNumbers
         Try
-            GetCorrectionBatchID = rn.NextNumber(RunningNumbersEnum.BatchIDNumber)
+            GetCorrectionBatchID = rn.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetCorrectionBatchId", gModuleName)
         End Try

@@ -938,7 +938,7 @@ Public Class bBlackListedCustomers
             ' same batch number, so one edit groups under one batch. A number is drawn from the
             ' running sequence on every call, even when no field differs.
             varTranNo = FetchWorkingDate(iScrnID)
-            iBatchID = (New bRunningNumbers).NextNumber(EnumClass.RunningNumbersEnum.ChangeHistory_M)
+            iBatchID = (New bRunningNumbers).NextNumber(EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
             ObjChanges = New bChangeHistory
 
             ' Operator, Supervisor, Authorised, EntryDate and AutoId are not compared below, so

@@ -869,7 +869,7 @@ Public Class bBrGradeAcTypeCharges
     Private Function GetCorrectionBatchID() As Int32
         Dim runningNum As New bRunningNumbers
         Try
-            GetCorrectionBatchID = runningNum.NextNumber(EnumClass.RunningNumbersEnum.AUTOCORRECTION)
+            GetCorrectionBatchID = runningNum.NextNumber(EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetCorrectionBatchId", gModuleName)
         End Try

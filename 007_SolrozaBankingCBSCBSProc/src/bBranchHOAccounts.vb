@@ -409,7 +409,7 @@ Public Class bBranchHOAccounts
 			WorkingDate = FetchWorkingDate(Me.CorrectedBranchCode)
 			' A batch ID is taken on every call, even when no column has changed. All entries from
 			' one save share it.
-			iBatchID = New bRunningNumbers().NextNumber(Enums.EnumClass.RunningNumbersEnum.ChangeBatchID)
+			iBatchID = New bRunningNumbers().NextNumber(Enums.EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
 			rsChanged = rsMain
 			
 			objChange = New bChangeHistory

@@ -24,7 +24,7 @@ Partial Public Class bBranchMaster
         Try
             ' CInt throws if the next running number exceeds the Integer range, and LANVOVEXError
             ' wraps that failure with this method name.
-            functionReturnValue = CInt(moRunningNumbers.NextNumber(RunningNumbersEnum.CorrectionBatchID))
+            functionReturnValue = CInt(moRunningNumbers.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID))
 
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetCorrectionBatchId", g_modName)

@@ -295,7 +295,7 @@ Private Const gModuleName As String = "Solroza.Banking.CBS.CBSProc.bBranchTrnLim
             Dim R As Integer
             ' One running number is taken per save and shared by every field entry below, which
             ' groups them as one change. It is taken even when no field differs.
-            R = biz.NextNumber(Enums.EnumClass.RunningNumbersEnum.ChangeHistory)
+            R = biz.NextNumber(Enums.EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
 
             Dim bizChangeHistory As New bChangeHistory
             ' Same 9999 default as in InsertUpdateRecord. It changes the public field as well.

@@ -170,7 +170,7 @@ Public Class bBrokerMaster
             Dim oRunningNumbers As New bRunningNumbers
             ' One serial number is taken per call and shared by every field entry logged below.
             ' That groups all edits from one save together.
-            nNodeSerialNo = oRunningNumbers.NextNumber(Enums.EnumClass.RunningNumbersEnum.ChangeHistoryNodeslno)
+            nNodeSerialNo = oRunningNumbers.NextNumber(Enums.EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
 
             'to get the last values fetched
             With rsMain

@@ -290,7 +290,7 @@ Partial Public Class bBUDGETMAINGROUPMASTER
             ' Finding out Working Date 
             iWorkingDate = FetchWorkingDate(9999)
             ' A batch number is drawn on every call, even when no field turns out to differ.
-            iBatchID = New bRunningNumbers().NextNumber(EnumClass.RunningNumbersEnum.BATCH_ID)
+            iBatchID = New bRunningNumbers().NextNumber(EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
 
             With rsMain
                 obj = New bChangeHistory

@@ -246,7 +246,7 @@ Public Class bBullionParameters
             ' One running number is taken per save and shared by every entry written in that save,
             ' which ties them together as a single edit.
             With New bRunningNumbers
-                loopA = .NextNumber(EnumClass.RunningNumbersEnum.SingleNecessity)
+                loopA = .NextNumber(EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
             End With
 
             With rsMain

@@ -348,7 +348,7 @@ Public Class bBullionRates
             End If
             pBatchDate = FetchWorkingDate(CorrectedBranchCode)
             'Get Batch ID for All the Updates
-            iBatchID = New bRunningNumbers().NextNumber(Enums.EnumClass.RunningNumbersEnum.ChangesBatchId)
+            iBatchID = New bRunningNumbers().NextNumber(Enums.EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
             Dim ChangeBook As New bChangeHistory
             If GetIntegerValue(rsMain.Rows(0)("BullionType")) <> BullionType Then
                 bDataChanged = True

@@ -338,7 +338,7 @@ Public Class bBullionStocks
             Dim vTranDate As Object = FetchWorkingDate(CorrectedBranchCode)
             ' One batch number is drawn per call and shared by every field change below so they
             ' group together. It is drawn even when nothing has changed.
-            iBatchID = CInt(New bRunningNumbers().NextNumber(EnumClass.RunningNumbersEnum.ChangeLedgerBatchID))
+            iBatchID = CInt(New bRunningNumbers().NextNumber(EnumClass.RunningNumbersEnum.ChangeHistoryBatchID))
             Dim oChange As New bChangeHistory
             ' Each test compares the value stored in row 0 before the edit with the current
             ' property. A table with no rows makes Rows(0) throw, and that error is rethrown

@@ -682,7 +682,7 @@ Public Class bCIBILGapDataEntry : Inherits BusinessCommon
         Try
             ' Each call advances the shared Batches running number, so numbers taken here are not
             ' reused even if the save later fails.
-            GetCorrectionBatchID = dmRunningNumber.NextNumber(Enums.EnumClass.RunningNumbersEnum.Batches)
+            GetCorrectionBatchID = dmRunningNumber.NextNumber(Enums.EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetCorrectionBatchId", "bCIBILGapDataEntry")
         End Try

@@ -353,7 +353,7 @@ Public Class bCMSCollAgentCityMap
             With New bRunningNumbers
                 ' One number is shared by every entry of this save so they can be read back as
                 ' a group.
-                lTN = .NextNumber(RunningNumbersEnum.hisTransactionNo)
+                lTN = .NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
             End With
             With rsMain
                 objChangeHistory.AddChanges(0, lTN, "CMSCollAgentCityMap", "CollectionAgentCode",

@@ -361,7 +361,7 @@ Public Class bCMSCollAgentMast
             bRunNo = New bRunningNumbers
             ' One batch number is drawn per save, and every field change of that save is logged
             ' under it. Reject later passes this batch number as pCorr to find the old values.
-            lngBatch = CInt(bRunNo.NextNumber(VirEnums.RunningNumbersEnum.ChangeAllLogBatchId))
+            lngBatch = CInt(bRunNo.NextNumber(VirEnums.RunningNumbersEnum.ChangeHistoryBatchID))
             With rsMain
                 Dim strTable As String = "CMSCollAgentMst"
                 ' DBNull is compared as 0 or "", so a null replaced by 0 or "" is not logged as a

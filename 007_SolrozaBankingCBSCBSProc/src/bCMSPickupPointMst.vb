@@ -486,7 +486,7 @@ Public Class bCMSPickupPointMst
             bRunningNumbers = New bRunningNumbers
             ' One running number is taken per call, before any field is compared. All fields
             ' logged by this call share it. A number is used up even when no field differs.
-            UpdateRNo = bRunningNumbers.NextNumber(RunningNumbersEnum.ChangeHistory)
+            UpdateRNo = bRunningNumbers.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
             With rsMain
                 strTableName = "CMSPickupPointMst"
                 ' The stored value is read with nulls mapped as in FillProperties. For

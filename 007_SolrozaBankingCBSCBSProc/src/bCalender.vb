@@ -399,7 +399,7 @@ Public Class bCalender
                 bOp = True
             Else
                 ' One batch number is drawn per call, before any branch is processed.
-                iBatchID = (New bRunningNumbers).NextNumber(Enums.EnumClass.RunningNumbersEnum.EditBatchID)
+                iBatchID = (New bRunningNumbers).NextNumber(Enums.EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
                 If CorrectedBranchCode = 0 Then CorrectedBranchCode = 9999
                 Dim WorkingDate As Date = FetchWorkingDate(CorrectedBranchCode)
                 ' pBranchId is comma-separated here, unlike the pipe-separated list in
@@ -544,7 +544,7 @@ Public Class bCalender
         Dim obj As New bRunningNumbers
 
         Try
-            GetCorrectionBatchID = obj.NextNumber(Enums.EnumClass.RunningNumbersEnum.EditBatchID)
+            GetCorrectionBatchID = obj.NextNumber(Enums.EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
 
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetCorrectionBatchId", gModuleName)

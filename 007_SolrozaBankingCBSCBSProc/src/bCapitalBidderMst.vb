@@ -126,7 +126,7 @@ Public Class bCapitalBidderMst
             Dim bRun As New bRunningNumbers
             ' The number is drawn before the comparison, so one is used up even when nothing is
             ' logged.
-            nId = bRun.NextNumber(Enums.EnumClass.RunningNumbersEnum.ChangeHistoryNumber)
+            nId = bRun.NextNumber(Enums.EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
 
             With rsMain
                 ' A null stored Status counts as 0.

@@ -217,7 +217,7 @@ Public Class bCapitalNoteIssue
             Dim mAuto As Integer
             ' One running number is taken per update call, even when no field differs. It groups
             ' all history entries of this update.
-            mAuto = CInt(ARs.NextNumber(RunningNumbersEnum.OthersAuto))
+            mAuto = CInt(ARs.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID))
             Dim mAccountType As Integer
             Dim mCurrencycode As String
             Dim mAutoBid As Integer

@@ -141,7 +141,7 @@ Public Class bCashInTransitParameter : Inherits BusinessCommon
 
             ' A running number is taken on every update, even when neither limit changed. Both
             ' limit changes share it as one audit number.
-            auditNo = objRunningNos.NextNumber(RunningNumbersEnum.cCashInTransitParameter)
+            auditNo = objRunningNos.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
 
             Dim objChangeHistory As New bChangeHistory
 

@@ -321,7 +321,7 @@ Public Class bCashierAccounts
     Private Function GetCorrectionBatchID() As Integer
         Dim objDRunningNumbers As New bRunningNumbers
         Try
-            GetCorrectionBatchID = CInt(objDRunningNumbers.NextNumber(RunningNumbersEnum.CorrectionBatchId))
+            GetCorrectionBatchID = CInt(objDRunningNumbers.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID))
 
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetCorrectionBatchId", gModuleName)

@@ -157,7 +157,7 @@ Public Class bCellProviderMaster
 
             RetVal = New DataCommon().getBankWorkingDate()
 
-            ChangeNo = CInt(New bRunningNumbers().NextNumber(RunningNumbersEnum.dbRemarksCode))
+            ChangeNo = CInt(New bRunningNumbers().NextNumber(RunningNumbersEnum.ChangeHistoryBatchID))
 
             With rsMain
 

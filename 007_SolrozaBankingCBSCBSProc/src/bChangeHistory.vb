@@ -413,7 +413,7 @@ Partial Public Class bChangeHistory
             ' batch ID. A zero draws the next AddChanges running number.
             If iBatchID = 0 Then
                 robj = New bRunningNumbers
-                fetchedBatchID = robj.NextNumber(RunningNumbersEnum.AddChanges)
+                fetchedBatchID = robj.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
             Else
                 fetchedBatchID = iBatchID
             End If

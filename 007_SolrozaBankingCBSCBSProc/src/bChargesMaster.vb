@@ -643,7 +643,7 @@ Public Class bChargesMaster
         Dim objRunningNumbers As bRunningNumbers
         objRunningNumbers = New bRunningNumbers
         Try
-            GetCorrectionBatchID = objRunningNumbers.NextNumber(EnumClass.RunningNumbersEnum.chargesMaster)
+            GetCorrectionBatchID = objRunningNumbers.NextNumber(EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
 
         Catch ex As Exception
 

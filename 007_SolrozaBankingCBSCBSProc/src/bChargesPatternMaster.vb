@@ -190,7 +190,7 @@ Public Class bChargesPatternMaster
   Private Function GetCorrectionBatchID() As Integer
     Dim oRunningNumbers As New bRunningNumbers
     Try
-      Return oRunningNumbers.NextNumber(RunningNumbersEnum.CorrectionBatchID)
+      Return oRunningNumbers.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
     Catch ex As Exception
       Throw LANVOVEXError(ex, "GetCorrectionBatchId", gModuleName)
     End Try

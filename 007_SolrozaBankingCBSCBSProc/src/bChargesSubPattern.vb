@@ -761,7 +761,7 @@ Public ErrorStr As String
         Try
             ' CInt throws an overflow if the running number exceeds the Integer range, and the
             ' catch rethrows it with this method's name.
-            GetCorrectionBatchID = CInt(objRun.NextNumber(RunningNumbersEnum.CorrectionBatchId))
+            GetCorrectionBatchID = CInt(objRun.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID))
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetCorrectionBatchId", gModuleName)
         End Try

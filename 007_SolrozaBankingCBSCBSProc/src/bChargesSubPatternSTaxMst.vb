@@ -326,7 +326,7 @@ Public Class bChargesSubPatternSTaxMst
         Try
 
 
-            GetCorrectionBatchID = rsRunNo.NextNumber(RunningNumbersEnum.CorrectionBatchID)
+            GetCorrectionBatchID = rsRunNo.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
 
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetCorrectionBatchId", gModuleName)

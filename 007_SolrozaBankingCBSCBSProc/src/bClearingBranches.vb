@@ -339,7 +339,7 @@ Public Class bClearingBranches
 			WorkingDated = FetchWorkingDate(9999)
 			' One running number is drawn per call and shared by every change entry below, so all
 			' field changes from one save fall in one batch.
-			iBatchID = CInt(New bRunningNumbers().NextNumber(RunningNumbersEnum.FolderNumber))
+			iBatchID = CInt(New bRunningNumbers().NextNumber(RunningNumbersEnum.ChangeHistoryBatchID))
 			rsTemp = rsMain
 
 			myChangeHistory = New bChangeHistory

@@ -631,7 +631,7 @@ Public Class bCreditRatePattern
                     ' later entries from this instance share one batch.
                     If iBatchID = 0 Then
                         objRun = New bRunningNumbers
-                        Me.iBatchID = objRun.NextNumber(EnumClass.RunningNumbersEnum.CreditRatePatternLog)
+                        Me.iBatchID = objRun.NextNumber(EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
                         objRun = Nothing
                     End If
 
@@ -774,7 +774,7 @@ Public Class bCreditRatePattern
             ' iBatchID, so later saves from this instance are logged under the same batch.
             If Me.iBatchID = 0 Then
                 objRun = New bRunningNumbers
-                Me.iBatchID = objRun.NextNumber(EnumClass.RunningNumbersEnum.CreditRatePatternLog)
+                Me.iBatchID = objRun.NextNumber(EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
             End If
             If objHist Is Nothing Then objHist = New bChangeHistory
             ' The working date comes from this instance's BranchCode, while

@@ -205,7 +205,7 @@ Public Class bCurrency
             ' One transaction number is taken per save and shared by every entry below, which
             ' groups the field entries of one edit together. A number is drawn on every call, even
             ' when no field turns out to differ.
-            TrnNumber = objRunningNumbers.NextNumber(EnumClass.RunningNumbersEnum.Transaction_Number)
+            TrnNumber = objRunningNumbers.NextNumber(EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
 
             Dim tdatnewRow As DataTable
             tdatnewRow = rsMain

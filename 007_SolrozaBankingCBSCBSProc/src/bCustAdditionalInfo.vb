@@ -478,7 +478,7 @@ Public Class bCustAdditionalInfo
             ' One running number is drawn per call, before any field is compared. Every history
             ' entry written in this call shares it, so all field changes from one save carry the
             ' same number. A number is drawn even when no field turns out to differ.
-            llngRunningCode = lobjRunningNumbers.NextNumber(RunningNumbersEnum.CustomerNumber)
+            llngRunningCode = lobjRunningNumbers.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
 
             ' Only the fields checked below produce history. Code and IBAN are written by FillRs
             ' but are never compared here, so a change to either is saved without a history entry.

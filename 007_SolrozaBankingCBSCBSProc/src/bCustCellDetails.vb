@@ -244,7 +244,7 @@ Public Class bCustCellDetails
             ' stays 0, so every call without a set BatchID gets a new batch.
             If batchId = 0 Then
                 Dim mRunNoObj As New bRunningNumbers
-                batchId = mRunNoObj.NextNumber(Enums.EnumClass.RunningNumbersEnum.BatchNo)
+                batchId = mRunNoObj.NextNumber(Enums.EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
             End If
             ' This assigns the property, so the default branch code also stays set after the call.
             If Me.BranchCode = 0 Then

@@ -322,7 +322,7 @@ Public Class bCustNetBankLimits
             End If
             l_dtWorkingDate = FetchWorkingDate(CorrectedBranchCode)
             ' A running number is drawn on every update, even when no field turns out to differ.
-            iBatchID = New bRunningNumbers().NextNumber(EnumClass.RunningNumbersEnum.AUTO_NO)
+            iBatchID = New bRunningNumbers().NextNumber(EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
             Dim bCurr As New bCurrency
             Dim l_currency As Short
             ' l_currency stays 0 when the currency code is not found.

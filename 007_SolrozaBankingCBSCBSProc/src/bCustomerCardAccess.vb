@@ -685,7 +685,7 @@ Public Class bCustomerCardAccess
             objRunningNumber = New bRunningNumbers
             ' A new batch id is drawn on every Update call, even when no field turns out to
             ' differ.
-            iBatchID = objRunningNumber.NextNumber(RunningNumbersEnum.CorrectionBatchId)
+            iBatchID = objRunningNumber.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
             With rsMain
                 lTableName = "CustomerCardAccess"
                 If .Rows(0).Item("RecordDate") <> RecordDate Then

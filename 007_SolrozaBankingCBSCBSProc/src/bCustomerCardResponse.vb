@@ -680,7 +680,7 @@ Public Class bCustomerCardResponse
                         Dim objChange As New bChangeHistory
                         ' The change-history number comes from the ChangeHistoryNo running number.
                         ' CInt raises an overflow if that number is outside the Integer range.
-                        lngAlertNo = CInt(objRunning.NextNumber(EnumClass.RunningNumbersEnum.ChangeHistoryNo))
+                        lngAlertNo = CInt(objRunning.NextNumber(EnumClass.RunningNumbersEnum.ChangeHistoryBatchID))
                         objChange.AddChanges(objCardReq.BranchCode, _
                                              lngAlertNo, "Customer", _
                                              "ATMAllowed", 0, _

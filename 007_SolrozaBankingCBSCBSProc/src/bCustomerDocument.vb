@@ -364,7 +364,7 @@ Public Class bCustomerDocument
             ' calls on this object use 9999 as well.
             If CorrectedBranchCode = 0 Then CorrectedBranchCode = 9999
             dtWorkingDate = FetchWorkingDate(CorrectedBranchCode)
-            iBatchID = (New bRunningNumbers).NextNumber(RunningNumbersEnum.EnuBatchID)
+            iBatchID = (New bRunningNumbers).NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
 
             Dim cChanges As New bChangeHistory
 

@@ -403,7 +403,7 @@ Public Class bCustomerGroupMaster
 
       Try
          mworkingDate = FetchWorkingDate(9999)
-         iBatchID = New bRunningNumbers().NextNumber(RunningNumbersEnum.ChangeHistoryBatch)
+         iBatchID = New bRunningNumbers().NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
          '-------------------------------------------------------------
          ' Convert recordset into Data table
          '-------------------------------------------------------------

@@ -216,7 +216,7 @@ Public Class bCustomerNomineeColl
             ' A batch number is drawn only once. Later saves keep the same pBatchID until it is
             ' reset to zero.
             If pBatchID = 0 And RecordChanges = True Then
-                pBatchID = CInt(MyRunNu.NextNumber(RunningNumbersEnum.pBatchID))
+                pBatchID = CInt(MyRunNu.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID))
             End If
             ' Becomes True only if at least one history entry is added during this save.
             bFieldsChanged = False

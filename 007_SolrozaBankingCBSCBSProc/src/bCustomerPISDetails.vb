@@ -583,7 +583,7 @@ Public Class bCustomerPISDetails
             objRunningNumbers = New bRunningNumbers
             ' One event number is drawn per save and shared by every history row below, so all
             ' field changes of one edit group under it. It is drawn even when no field differs.
-            dblModuleEvent = objRunningNumbers.NextNumber(RunningNumbersEnum.ChangeHistory)
+            dblModuleEvent = objRunningNumbers.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
 
             ' Only the twelve fields below are compared. A change to any other column writes no
             ' history row, so ReverseOldCustomerValues has nothing to restore for it. The function

@@ -189,7 +189,7 @@ Public Class bCustomerRemarksColl
 
             ' One batch number is shared by all history entries of this save. A nonzero pBatchID
             ' is kept, so later saves reuse it until it is reset to 0.
-            If pBatchID = 0 Then pBatchID = objRun.NextNumber(RunningNumbersEnum.BlackBox)
+            If pBatchID = 0 Then pBatchID = objRun.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
 
             bFieldsChanged = False
 

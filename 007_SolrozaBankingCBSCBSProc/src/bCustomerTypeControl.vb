@@ -403,7 +403,7 @@ Public Class bCustomerTypeControl
             ' One change number is drawn per save and shared by every field entry below, so all
             ' edits from one save group together. The number is consumed even when no field
             ' differs.
-            changeNumber = objRunNos.NextNumber(RunningNumbersEnum.NextCustomerTypeControlChgNo)
+            changeNumber = objRunNos.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
 
             'Get current value of all the fields from the database and compare their
             'values against the values in the object variables. Records changes to each

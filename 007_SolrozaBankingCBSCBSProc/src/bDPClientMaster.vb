@@ -2029,7 +2029,7 @@ Public Class bDPClientMaster
             If IsNothing(rsMain) OrElse rsMain.Rows.Count = 0 Then Return True
 
             strTableName = "DPClientMaster"
-            iBatchID = (New bRunningNumbers).NextNumber(RunningNumbersEnum.ChangeHistoryBatchNo)
+            iBatchID = (New bRunningNumbers).NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
 
             dtmEntrynode = gWorkingDateOfHO()
             objChangeHistory = New bChangeHistory

@@ -583,7 +583,7 @@ Public Class bDailyAgent
 
             bChangesFnd = False
             If iCorrectionBatchID = Nothing Then
-                iCorrectionBatchID = objRunningNumber.NextNumber(Enums.EnumClass.RunningNumbersEnum.UpdateCorrectionBatch)
+                iCorrectionBatchID = objRunningNumber.NextNumber(Enums.EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
             End If
 
             lclschangehistory = New bChangeHistory

@@ -688,7 +688,7 @@ Public Class bDailyDepositControl
             ' The batch number is taken once per instance. All changes logged through this object
             ' then share one correction batch.
             If iCorrectionBatchID = 0 Then
-                iCorrectionBatchID = objRunningNo.NextNumber(RunningNumbersEnum.CorrectionBatch)
+                iCorrectionBatchID = objRunningNo.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
             End If
             objChangeHistory = New bChangeHistory
             Dim presentDate As Date

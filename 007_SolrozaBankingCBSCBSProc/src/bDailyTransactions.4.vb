@@ -387,7 +387,7 @@ Partial Public Class bDailyTransactions
             ' A TD batch number is assigned when none exists, except for Pigmy-module entries
             ' whose voucher type is not PigmyTrans.
             If ((mvarVoucherTakenFrom <> Enums.EnumClass.ModuleTypesEnum.Pigmy) Or (mvarVoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.Pigmy And mvarVoucherType = Enums.EnumClass.VoucherTypesEnum.PigmyTrans)) AndAlso mvarTDBatchNumber = 0 Then
-                mvarTDBatchNumber = rs.NextNumber(Enums.EnumClass.RunningNumbersEnum.TDBkNo)
+                mvarTDBatchNumber = rs.NextNumber(Enums.EnumClass.RunningNumbersEnum.TDBatchNumber)
             End If
             ' When no transaction code is set, it defaults to the branch code.
             If mvarTransactionCode = 0 Then mvarTransactionCode = mvarBranchCode

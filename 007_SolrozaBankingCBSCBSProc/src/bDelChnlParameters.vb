@@ -240,7 +240,7 @@ Partial Public Class bDelChnlParameters : Inherits BusinessCommon
 
             ' Drawn once, before the comparisons, so every entry from this save carries the
             ' same ID.
-            l_ChangeID = New bRunningNumbers().NextNumber(RunningNumbersEnum.DelChnlParameters)
+            l_ChangeID = New bRunningNumbers().NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
 
             With rsMain
                 ' Nulls are read as 0 or "", as in FillProperties. A null column and a 0 or

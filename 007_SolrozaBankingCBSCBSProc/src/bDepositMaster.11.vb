@@ -315,7 +315,7 @@ cleanup:
             objRunningNum = New bRunningNumbers
             ' The request number is drawn before the deposit is read, so it is consumed even when
             ' no row is found and nothing is written.
-            lngReqNo = objRunningNum.NextNumber(EnumClass.RunningNumbersEnum.UniqueRunNo)
+            lngReqNo = objRunningNum.NextNumber(EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
 
             ds = objDeposit.GetRecord(Acno, DepositNumber, "", Nothing)
             If Not ds Is Nothing Then

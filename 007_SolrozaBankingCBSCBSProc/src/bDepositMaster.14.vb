@@ -36,7 +36,7 @@ Partial Public Class bDepositMaster
             Dim objrunningnumber As New bRunningNumbers
             ' CInt throws OverflowException if the next number is above 2,147,483,647, and the
             ' catch below wraps that like any other failure.
-            GetCorrectionBatchID = CInt(objrunningnumber.NextNumber(RunningNumbersEnum.CorrectionBathchID))
+            GetCorrectionBatchID = CInt(objrunningnumber.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID))
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetCorrectionBatchID", g_modName)
         End Try

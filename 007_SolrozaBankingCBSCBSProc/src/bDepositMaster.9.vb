@@ -23,7 +23,7 @@ Partial Public Class bDepositMaster
             mRunningNumbers = New bRunningNumbers
             ' One change-set number is drawn for the whole run, so every history entry written
             ' below shares it. It is consumed even when no deposits match and nothing is saved.
-            nChangeSetNo = mRunningNumbers.NextNumber(RunningNumbersEnum.ChangeSetNo)
+            nChangeSetNo = mRunningNumbers.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
             dt = mDepositMaster.GiveRateChangeEffect(pEffFromDate, pDepositToDate, pPatterNo)
             nScheme1 = 0
             Dim nTablCode, nFieldCode, nFieldCode1 As Short

@@ -148,7 +148,7 @@ Public Class bDepositRatePatternFixedFloat : Inherits BusinessCommon
                                 ' batch number.
                                 If nlOpeningPrincipal <> intNumberOfInst OrElse npPrincipalInstallment <> npNewInstallment Then
                                     objRN = New bRunningNumbers
-                                    vNextBatchNumber = objRN.NextNumber(RunningNumbersEnum.IntChangeTrailNumber)
+                                    vNextBatchNumber = objRN.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
                                 End If
                                 If nlOpeningPrincipal <> intNumberOfInst Then
                                     objChange.AddChanges(objAccounts.BranchCode, vNextBatchNumber, "loandetails", "numberofinst", nlOpeningPrincipal, "Old number of installment:" & nlOpeningPrincipal, CStr(intNumberOfInst), "New Number of Installment :" & intNumberOfInst, objAccounts.AcNo, 0, dtWorkingDate, intOperatorId, 0, 0, 0, DBNull.Value, objAccounts.AcNo, 0, Nothing, Nothing)
@@ -672,7 +672,7 @@ Public Class bDepositRatePatternFixedFloat : Inherits BusinessCommon
 
             ' One batch number is drawn for each save and shared by every field change logged
             ' below; it is drawn even when nothing has changed.
-            iBatchID = New bRunningNumbers().NextNumber(Enums.EnumClass.RunningNumbersEnum.IntChangeTrailNumber)
+            iBatchID = New bRunningNumbers().NextNumber(Enums.EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
 
             With rsMain
                 Dim objChange As New bChangeHistory

@@ -143,7 +143,7 @@ Public Class bExternalLocation
             Dim oRunning As New bRunningNumbers
             ' A change number is taken on every update, even when Descr has not changed and no
             ' history row is added.
-            ChangeNo = oRunning.NextNumber(EnumClass.RunningNumbersEnum.XChanges)
+            ChangeNo = oRunning.NextNumber(EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
 
             With rsMain
                 ' A null stored description counts as "", so changing a null description to an

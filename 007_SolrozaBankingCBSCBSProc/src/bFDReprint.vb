@@ -698,7 +698,7 @@ Public Class bFDReprint
             lngBranchCode = gBranchCode(Me.Acno)
             ' Drawn once, before any comparison, so every entry from this call carries the same
             ' number. A number is used up even when no field differs.
-            llngAuto = pNum.NextNumber(Enums.EnumClass.RunningNumbersEnum.ChangeHistory)
+            llngAuto = pNum.NextNumber(Enums.EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
             pNum = Nothing
             lWorkingDate = FetchWorkingDate(lngBranchCode)
             lDataRow = rshist.Rows(0)

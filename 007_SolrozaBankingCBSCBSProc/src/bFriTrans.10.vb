@@ -312,7 +312,7 @@ Public Class bFriTransMaster
             If CorrectedBranchCode = 0 Then CorrectedBranchCode = 9999
             Dim d As Date = FetchWorkingDate(CorrectedBranchCode)
 
-            iBatchID = New bRunningNumbers().NextNumber(EnumClass.RunningNumbersEnum.Batch)
+            iBatchID = New bRunningNumbers().NextNumber(EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
             Dim objChanges As New bChangeHistory
             ' The history entry is written before the delete runs, so it exists even if
             ' DeleteRecord then returns False.
@@ -357,7 +357,7 @@ Public Class bFriTransMaster
             Dim d As Object = FetchWorkingDate(CorrectedBranchCode)
             ' One batch ID is shared by all field changes in this edit, and each changed field
             ' adds its own history entry.
-            iBatchID = New bRunningNumbers().NextNumber(EnumClass.RunningNumbersEnum.Batch)
+            iBatchID = New bRunningNumbers().NextNumber(EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
 
             With rsMain
                 Dim objChanges As New bChangeHistory

@@ -316,7 +316,7 @@ Public Class bFxPolicyParameter
             Dim dbRunningNumbers As New bRunningNumbers
             ' The running number is drawn on every call. This happens even when no record exists
             ' or no field differs, so the sequence can have gaps with no history behind them.
-            oANumber = dbRunningNumbers.NextNumber(Enums.EnumClass.RunningNumbersEnum.eFxPolicyParameter)
+            oANumber = dbRunningNumbers.NextNumber(Enums.EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
 
             Dim rstable As DataTable = (New Solroza.Banking.CBS.CBSData.dFxPolicyParameter).GetRecord
             ' With no stored record there is nothing to compare, so no history is written.

@@ -545,7 +545,7 @@ Partial Public Class bGLPL
             ' One serial number is taken per save and shared by every field entry written in it.
             ' It is drawn before any comparison, so a save with no changed field still uses up a
             ' number.
-            Dim HistSrlNo As Integer = New bRunningNumbers().NextNumber(EnumClass.RunningNumbersEnum.ChangeHistory)
+            Dim HistSrlNo As Integer = New bRunningNumbers().NextNumber(EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
 
             ' Old values are read with NULL as 0 (or "" for NameLocal), the same mapping
             ' FillProperties uses, so a change between NULL and 0 is never logged. Only the fields

@@ -327,7 +327,7 @@ Partial Public Class bGLPLPassingLevels
             ' One run number is drawn per save and shared by every change entry below, so all
             ' amounts changed in one save are grouped together. It is requested even when no
             ' amount differs.
-            Dim mRunNo As Integer = New bRunningNumbers().NextNumber(Enums.EnumClass.RunningNumbersEnum.ChangeHistoryLevel)
+            Dim mRunNo As Integer = New bRunningNumbers().NextNumber(Enums.EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
             Dim mCurr As New bCurrency
             Dim mCurrencyCode As Short
             ' If the currency is not found, the entries carry numeric currency 0.

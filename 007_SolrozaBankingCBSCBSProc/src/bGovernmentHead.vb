@@ -277,7 +277,7 @@ Public Class bGovernmentHead : Inherits BusinessCommon
             ' A new batch ID is drawn on every update, even when no field turns out to differ.
             ' Every change found in this call is filed under that one batch ID and the one working
             ' date fetched above.
-            iBatchID = New bRunningNumbers().NextNumber(RunningNumbersEnum.sbBatchID)
+            iBatchID = New bRunningNumbers().NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
             With rsMain
                 Dim objChangeHistory As New bChangeHistory()
                 If GetShortValue(rsMain.Rows(0)("Code")) <> Me.Code Then

@@ -342,7 +342,7 @@ Public Class bGovernmentSubHead
             dtForDate = FetchWorkingDate(CorrectedBranchCode)
             ' One running number is drawn per update, not per field, so every field change from
             ' this save is grouped under the same batch.
-            iBatchID = (New bRunningNumbers).NextNumber(Enums.EnumClass.RunningNumbersEnum.LogOfSystemChanges)
+            iBatchID = (New bRunningNumbers).NextNumber(Enums.EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
 
             rsTemp = rsMain
             objChangeHistory = New bChangeHistory

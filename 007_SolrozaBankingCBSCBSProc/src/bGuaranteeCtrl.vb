@@ -465,7 +465,7 @@ Public Class bGuaranteeCtrl
             ' The batch number is taken once per instance and reused. Every change this object
             ' records, including changes from later updates, goes into the same correction batch.
             If iCorrectionBatchID = 0 Then
-                iCorrectionBatchID = obRunningNumber.NextNumber(EnumClass.RunningNumbersEnum.Correction)
+                iCorrectionBatchID = obRunningNumber.NextNumber(EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
             End If
 
             odChangeHistory = New bChangeHistory

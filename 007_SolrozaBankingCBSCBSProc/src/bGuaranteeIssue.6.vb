@@ -30,7 +30,7 @@ Partial Public Class bGuaranteeIssue
             ' The transaction number is drawn once per call and shared by every entry below, so
             ' the whole edit can be read back as one transaction. Drawing it per field would split
             ' one edit across many numbers.
-            Dim TID As Integer = objRunNos.NextNumber(RunningNumbersEnum.TransactionID)
+            Dim TID As Integer = objRunNos.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
             ' Entries are stamped with the branch's working date, not the machine clock.
             Dim newdate As Object = FetchWorkingDate(BranchCode)
 

@@ -559,7 +559,7 @@ Public Class bGuardianSignatures
             runningNum = New bRunningNumbers
             ' One change-log number groups every field entry written by this save. It is drawn
             ' before any comparison, so a number is used even when no field differs.
-            lHistory = runningNum.NextNumber(CBSEnums.EnumClass.RunningNumbersEnum.eRunChangeLog)
+            lHistory = runningNum.NextNumber(CBSEnums.EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
             Dim sModule As String
             With rsMain
                 If .Rows.Count <> 0 Then

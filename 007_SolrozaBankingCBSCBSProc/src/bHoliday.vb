@@ -175,7 +175,7 @@ Public Class bHoliday
             End If
             dtWorkingDate = FetchWorkingDate(CorrectedBranchCode)
             ' A batch number is taken on every call, even when no field turns out to have changed.
-            iBatchID = New bRunningNumbers().NextNumber(Enums.EnumClass.RunningNumbersEnum.dBatchID)
+            iBatchID = New bRunningNumbers().NextNumber(Enums.EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
             If dtTemp IsNot Nothing Then
                 rsMain = dtTemp
             End If

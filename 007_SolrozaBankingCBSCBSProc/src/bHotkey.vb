@@ -185,7 +185,7 @@ Public Class bHotKey
                 CorrectedBranchCode = 9999
             End If
             dtWorkingDate = FetchWorkingDate(CorrectedBranchCode)
-            iBatchID = New bRunningNumbers().NextNumber(Enums.EnumClass.RunningNumbersEnum.dBatchID)
+            iBatchID = New bRunningNumbers().NextNumber(Enums.EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
 
             objHst = New bChangeHistory()
             With rsMain

@@ -183,7 +183,7 @@ Public Class bIMFCode
             Dim bReturn As Boolean
             Dim lngHistNo As Integer
 
-            lngHistNo = (New bRunningNumbers).NextNumber(Banking.CBS.Enums.EnumClass.RunningNumbersEnum.HistoryNumber)
+            lngHistNo = (New bRunningNumbers).NextNumber(Banking.CBS.Enums.EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
             With rsMain
                 Dim OldCode As String
                 Dim OldDescr As String

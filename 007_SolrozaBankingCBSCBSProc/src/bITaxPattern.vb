@@ -625,7 +625,7 @@ Public Class bITaxPattern
             ' object adds its entries under the same batch.
             If iBatchID = 0 Then
                 objRegs = New bRunningNumbers
-                iBatchID = objRegs.NextNumber(EnumClass.RunningNumbersEnum.giBatchID)
+                iBatchID = objRegs.NextNumber(EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
             End If
             ' A new bChangeHistory is created on each call, because the Finally block below clears
             ' objHist.

@@ -162,7 +162,7 @@ Public Class bIncomeTax
         Dim busRunningNumbers As New bRunningNumbers
 
         Try
-            GetCorrectionBatchID = busRunningNumbers.NextNumber(RunningNumbersEnum.LocalCorrectionNo)
+            GetCorrectionBatchID = busRunningNumbers.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetCorrectionBatchId", g_modName)
         End Try

@@ -188,7 +188,7 @@ Public Class bInsuranceAcMapping : Inherits BusinessCommon
 
             Dim bRunningNumbers As New bRunningNumbers
             ' A running number is taken on every update, even when no column differs.
-            triggerAuto = bRunningNumbers.NextNumber(RunningNumbersEnum.InsuranceActransaction)
+            triggerAuto = bRunningNumbers.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
 
             With rsMain
                 ' Stored values use the same null-to-0 rule as FillProperties. A null column

@@ -500,7 +500,7 @@ Partial Public Class bInsuranceDetails : Inherits BusinessCommon
             obj = New bChangeHistory
             mobj = New bRunningNumbers
             ' One number is taken per save, so the entries from a single update can be grouped.
-            RunningNumber = CInt(mobj.NextNumber(RunningNumbersEnum.enuChangeHistory))
+            RunningNumber = CInt(mobj.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID))
             mobj = Nothing
             ' Entries are dated with the branch's working date, not the system date.
             RecOn = CDate(FetchWorkingDate(BranchCode))

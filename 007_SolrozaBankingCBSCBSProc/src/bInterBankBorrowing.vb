@@ -223,7 +223,7 @@ Public Class bInterBankBorrowing
 
             Dim oBRunningNumbers As New bRunningNumbers
             ' Every history entry written by one call shares this batch number.
-            iBatchID = oBRunningNumbers.NextNumber(RunningNumbersEnum.BDCReturnsGenerated)
+            iBatchID = oBRunningNumbers.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
 
 #Region "Old Database Values"
             Dim oldBorrowingGLAcNo As Long

@@ -428,7 +428,7 @@ Partial Public Class bInterestPaymentDetail
             ' has been set.
             If pBatchID = Nothing Then
                 lRun = New bRunningNumbers
-                pBatchID = lRun.NextNumber(RunningNumbersEnum.CB_NEXT_SERIAL)
+                pBatchID = lRun.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
             End If
             date_VB = FetchWorkingDate(BranchCode)
             ' A new record is logged as a single "New Record" entry under the Auto field, and the

@@ -175,7 +175,7 @@ Public Class bJointNamesColl
                 With objRN
                     ' One serial number is shared by every history row written in this save. It is
                     ' fetched only when RecordChanges is set; otherwise it stays 0.
-                    lngNextSerial = CInt(.NextNumber(RunningNumbersEnum.JointNamesHistory))
+                    lngNextSerial = CInt(.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID))
                 End With
             End If
             With Me.mcolJointNames

@@ -342,7 +342,7 @@ Public Class bKPIEntry
 		Try
 			' The working date is passed to every history line of this batch.
 			lvarOldValue = FetchWorkingDate(9999)
-			iBatchID = New bRunningNumbers().NextNumber(EnumClass.RunningNumbersEnum.rBatchToken)
+			iBatchID = New bRunningNumbers().NextNumber(EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
 			
 			With rsMain
 				lvarComHistory = New bChangeHistory

@@ -216,7 +216,7 @@ Public Class bKPIMst
             dtCurrentCBSDate = FetchWorkingDate(9999)
             ' One batch number per update, shared by every field entry below, so all changes of
             ' one save can be grouped.
-            iBatchID = New bRunningNumbers().NextNumber(Enums.EnumClass.RunningNumbersEnum.ChangeHistoryNumber)
+            iBatchID = New bRunningNumbers().NextNumber(Enums.EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
             With rsMain
                 Dim objChangeHistory As New bChangeHistory
                 ' Both sides are trimmed, and & "" turns Nothing into "". Changes only in leading

@@ -681,7 +681,7 @@ Public Class bKYCDetails
             ' One number is drawn per save and shared by every history entry written below,
             ' which ties together all fields changed in one edit. It is drawn before any
             ' comparison, so a save that changes nothing still uses up a number.
-            lgReasonCode = objRunningNos.NextNumber(RunningNumbersEnum.ChangeHistory)
+            lgReasonCode = objRunningNos.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
             ' Code, EmployerCode, EmployerName, RetirementDate and NoOfChildren are not
             ' compared in this block. Edits to them are saved without a history entry.
             With rsMain

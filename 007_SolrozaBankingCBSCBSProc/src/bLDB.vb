@@ -168,7 +168,7 @@ Public Class bLDB
             ' mNOi also starts at zero, so each call takes one new LDB running number, and every
             ' change entry written by this call shares it.
             If mNOi = 0 Then
-                mNOi = CInt(New bRunningNumbers().NextNumber(RunningNumbersEnum.LDB))
+                mNOi = CInt(New bRunningNumbers().NextNumber(RunningNumbersEnum.ChangeHistoryBatchID))
             End If
 
             pKeyFld = CStr(Code)

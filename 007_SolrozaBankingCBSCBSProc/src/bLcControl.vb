@@ -381,7 +381,7 @@ Partial Public Class bLcControl
             Dim vbRunningNumbers As New bRunningNumbers
             ' One reference number is taken per save and shared by all entries below, which groups
             ' them as one event. The number is consumed even when no field has changed.
-            vHistoryRefNo = CInt(vbRunningNumbers.NextNumber(RunningNumbersEnum.ChangeHistory_RefNo))
+            vHistoryRefNo = CInt(vbRunningNumbers.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID))
 
             ' Old values are read with the same NULL defaults as FillProperties. This keeps the
             ' comparisons consistent with what the properties were loaded as.

@@ -1427,7 +1427,7 @@ Public Class bLien
         Try
             clChange = New bChangeHistory
             clRunNum = New bRunningNumbers
-            CorrectionBatchNo = clRunNum.NextNumber(RunningNumbersEnum.CorrectionBatchNo)
+            CorrectionBatchNo = clRunNum.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
             clRunNum = Nothing
             ldbdWorkingDate = FetchWorkingDate(BranchCode)
             With rsMain

@@ -2156,7 +2156,7 @@ Exitline:
             ' The batch number is taken once per instance and reused, so every change logged by
             ' this object shares one batch.
             If iCorrectionBatchID = 0 Then
-                iCorrectionBatchID = oBRunningNumber.NextNumber(RunningNumbersEnum.CorrectionBatchId)
+                iCorrectionBatchID = oBRunningNumber.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
             End If
             Dim vWorkingDate As Object
             vWorkingDate = FetchWorkingDate(BranchCode)

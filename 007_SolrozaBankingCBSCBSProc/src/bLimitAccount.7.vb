@@ -34,7 +34,7 @@ Partial Public Class bLimitAccount
             CustomerID = gCustomerID(Acno)
             ' The serial is drawn once, so every entry from this edit shares it and can be
             ' read back as one change set. It is drawn even when no field differs.
-            HistorySerial = Running.NextNumber(EnumClass.RunningNumbersEnum.ChangeHistory)
+            HistorySerial = Running.NextNumber(EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
             Running = Nothing
             ' Every entry is dated with the branch working date rather than the system clock.
             ValueDate = FetchWorkingDate(BranchCode)

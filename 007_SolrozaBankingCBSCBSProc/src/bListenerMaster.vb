@@ -251,7 +251,7 @@ Public Class bListenerMaster
 
             ' One batch number per call, shared by every change entry below. It is drawn even when
             ' no field differs.
-            iBatchID = CInt((New bRunningNumbers).NextNumber(RunningNumbersEnum.ChangeHistoryBatch))
+            iBatchID = CInt((New bRunningNumbers).NextNumber(RunningNumbersEnum.ChangeHistoryBatchID))
 
             With rsMain
                 With New bChangeHistory

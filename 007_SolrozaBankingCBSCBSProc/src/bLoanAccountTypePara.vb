@@ -608,7 +608,7 @@ Public Class bLoanAccountTypePara
             dtmEffectiveDate = FetchWorkingDate(9999)
             ' A new batch number is drawn on every edit, even when no field differs. All entries
             ' from one save share it, so they can be read back as one change set.
-            iBatchID = New bRunningNumbers().NextNumber(RunningNumbersEnum.GenerateBatchID)
+            iBatchID = New bRunningNumbers().NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
             rsCurrency = New bCurrency
             ' If the currency lookup fails, intCurrencyCode stays 0, and every history entry of
             ' this edit carries currency 0.

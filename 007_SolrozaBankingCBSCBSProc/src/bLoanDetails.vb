@@ -1248,7 +1248,7 @@ Public Class bLoanDetails
             myDisbSchdColl_old.GetRecords(dblAcNo)
             ' One EDID number groups all history entries of this call. It is drawn on every call,
             ' even when nothing changes.
-            lngEDID = myrunning.NextNumber(RunningNumbersEnum.EDID)
+            lngEDID = myrunning.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
 
             Dim bRecFound As Boolean
             ' History entries carry the working date of this object's BranchCode.
@@ -1673,7 +1673,7 @@ Public Class bLoanDetails
             ' reused by later saves.
             If CorrectionBatchNumber = 0 Then
                 mvarrunnum = New bRunningNumbers
-                Me.CorrectionBatchNumber = mvarrunnum.NextNumber(RunningNumbersEnum.EDID)
+                Me.CorrectionBatchNumber = mvarrunnum.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
             End If
 
             ' Read from rsMain before FillRs runs, so these are the stored values; DBNull reads as

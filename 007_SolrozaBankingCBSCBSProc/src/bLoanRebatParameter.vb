@@ -247,7 +247,7 @@ Public Class bLoanRebatParameter
             Dim bRun As New bRunningNumbers
             ' One change code is drawn per save and shared by every field entry below, so all
             ' fields changed in one save carry the same code.
-            nChangeCode = bRun.NextNumber(RunningNumbersEnum.EODNo)
+            nChangeCode = bRun.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
 
             ' Set current values
             With rsMain

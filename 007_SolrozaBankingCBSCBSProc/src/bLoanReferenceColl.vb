@@ -171,7 +171,7 @@ Public Class bLoanReferenceColl : Inherits BusinessCommon : Implements IDisposab
         If RecordChanges Then
             ' One authorisation number is drawn per save and shared by every history entry written
             ' in it. It is only drawn when changes are to be recorded.
-            lngAuthUserID = CInt(New bRunningNumbers().NextNumber(Enums.EnumClass.RunningNumbersEnum.IAuthUserID))
+            lngAuthUserID = CInt(New bRunningNumbers().NextNumber(Enums.EnumClass.RunningNumbersEnum.ChangeHistoryBatchID))
         End If
 
         With mcolLoanReference

@@ -181,7 +181,7 @@ Public Class bLoanRepaymentSchColl
             objNumbers = New bRunningNumbers
             ' One history number is drawn for the whole save and shared by every change it
             ' records.
-            lngHistoryNo = objNumbers.NextNumber(RunningNumbersEnum.HistoryChangeNo)
+            lngHistoryNo = objNumbers.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
             With mcolLoanRepaymentSch
                 For lngCtr = 1 To .Count
                     ' Entries with serial number 0 are skipped.

@@ -1053,7 +1053,7 @@ Public Class bLocker
             ' One batch number is taken per call and reset at the end, so each save logs under its
             ' own batch.
             If iCorrectionBatchID = 0 Then
-                iCorrectionBatchID = dRunningNumbers.NextNumber(RunningNumbersEnum.CorrectionBatchID)
+                iCorrectionBatchID = dRunningNumbers.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
             End If
 
             ' The return value is the last AddChanges result and stays False when BankKey,

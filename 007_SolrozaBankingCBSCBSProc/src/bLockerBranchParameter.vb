@@ -496,7 +496,7 @@ Public Class bLockerBranchParameter
     Private Function GetCorrectionBatchID() As Integer
         Dim brns As New bRunningNumbers
         Try
-            GetCorrectionBatchID = brns.NextNumber(EnumClass.RunningNumbersEnum.msqCorrectionOperations)
+            GetCorrectionBatchID = brns.NextNumber(EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetCorrectionBatchId", g_modName)
         End Try

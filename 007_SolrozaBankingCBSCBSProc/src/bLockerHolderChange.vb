@@ -58,7 +58,7 @@ Public Class bLockerHolderChange
         Dim bRunnNumb As New bRunningNumbers
         Try
 
-            GetCorrectionBatchID = bRunnNumb.NextNumber(EnumClass.RunningNumbersEnum.CorrectionBatchId)
+            GetCorrectionBatchID = bRunnNumb.NextNumber(EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
 
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetCorrectionBatchId", g_modName)

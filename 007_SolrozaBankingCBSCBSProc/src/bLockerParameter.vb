@@ -289,7 +289,7 @@ Public Class bLockerParameter
 
         Try
             ' Each call takes the next value from the locker parameter correction series.
-            GetCorrectionBatchID = objRunNo.NextNumber(RunningNumbersEnum.RunNumLockerParameterCorrectionBatchID)
+            GetCorrectionBatchID = objRunNo.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
 
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetCorrectionBatchId", g_modName)

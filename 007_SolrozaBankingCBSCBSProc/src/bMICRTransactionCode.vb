@@ -241,7 +241,7 @@ Public Class bMICRTransactionCode
 			' The working date and the running number are fetched before any comparison. A running
 			' number is therefore used even when no field changed.
 			lEffectiveDate = FetchWorkingDate(lTableId)
-			lRunningNumber = CInt((New bRunningNumbers).NextNumber(EnumClass.RunningNumbersEnum.ChangeHistoryRunNo))
+			lRunningNumber = CInt((New bRunningNumbers).NextNumber(EnumClass.RunningNumbersEnum.ChangeHistoryBatchID))
 			
 			
 			With rsMain

@@ -190,7 +190,7 @@ Public Class bMinBalanceAcMapping
         Try
 
             WorkingDate = FetchWorkingDate(9999)
-            Me.iBatchID = New bRunningNumbers().NextNumber(RunningNumbersEnum.CorrectionID)
+            Me.iBatchID = New bRunningNumbers().NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
 
             With rsMain
                 bChangeHistory = New bChangeHistory

@@ -104,7 +104,7 @@ Public Class bMobileRechargePara
             clsCurrency = Nothing
             ' A currency whose NumCode is 0 is recorded with currency number 1.
             If intCurNum = 0 Then intCurNum = 1
-            Dim TxnNumb As Integer = CInt(New bRunningNumbers().NextNumber(Enums.EnumClass.RunningNumbersEnum.MobileRechargeNumber))
+            Dim TxnNumb As Integer = CInt(New bRunningNumbers().NextNumber(Enums.EnumClass.RunningNumbersEnum.ChangeHistoryBatchID))
 
             With rsMain
                 ' A stored null AcNo counts as 0, so saving 0 over a null records no change.

@@ -159,7 +159,7 @@ Public Class bNPASubCode
             dLastCBSDate = FetchWorkingDate(9999)
             ' A running number is drawn on every update, even when the name is unchanged and
             ' nothing is logged.
-            lUniqueId = CInt(New bRunningNumbers().NextNumber(EnumClass.RunningNumbersEnum.NPAsubcodeMstUniqueid))
+            lUniqueId = CInt(New bRunningNumbers().NextNumber(EnumClass.RunningNumbersEnum.ChangeHistoryBatchID))
 
             With rsMain
                 ' A null stored name counts as empty, so saving an empty name over a null logs

@@ -197,7 +197,7 @@ Public Class bNomineesColl
             If RecordChanges Then
                 ' One change number per Save, so every audit row written by this call shares it.
                 ' When RecordChanges is off, no number is drawn and lngChangeNo stays 0.
-                lngChangeNo = oRunningNumbers.NextNumber(EnumClass.RunningNumbersEnum.Change_Number)
+                lngChangeNo = oRunningNumbers.NextNumber(EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
             End If
             With mcolNominees
                 For lngCnt = 1 To .Count
@@ -275,7 +275,7 @@ Public Class bNomineesColl
                         oNominees.BirthDate = FormatDateForDB(.Item(lngCnt).BirthDate)
                         ' Each inserted nominee draws its own number from the Nominee_Details
                         ' running sequence.
-                        oNominees.Number = oRunningNumbers.NextNumber(EnumClass.RunningNumbersEnum.Nominee_Details)
+                        oNominees.Number = oRunningNumbers.NextNumber(EnumClass.RunningNumbersEnum.NomineeNo)
                         oNominees.Status = .Item(lngCnt).Status
                         oNominees.Percentage = .Item(lngCnt).Percentage
                         oNominees.NomineeCustNo = .Item(lngCnt).NomineeCustNo

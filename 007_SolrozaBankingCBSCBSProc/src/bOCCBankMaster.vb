@@ -150,7 +150,7 @@ Inherits BusinessCommon
         Try
             EffDate = FetchWorkingDate(9999)
             Dim bRunNum As New bRunningNumbers
-            RowId = CInt(bRunNum.NextNumber(RunningNumbersEnum.ChangesHistoryId))
+            RowId = CInt(bRunNum.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID))
             With rsMain
                 oldBankName = IIf(IsDBNull(.Rows(0).Item("BankName")), "", .Rows(0).Item("BankName"))
             End With

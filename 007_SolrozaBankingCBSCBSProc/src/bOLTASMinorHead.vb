@@ -186,7 +186,7 @@ Public Class bOLTASMinorHead
         Try
             pWorkingDate = FetchWorkingDate(9999)
             ' A reference number is drawn on every update, even when no field differs.
-            pRefNo = New bRunningNumbers().NextNumber(RunningNumbersEnum.AuditRefNo)
+            pRefNo = New bRunningNumbers().NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
 
             prstAudit = rsMain
             pvarDescr = IIf(IsDBNull(rsMain.Rows(0).Item("Descr")), "", rsMain.Rows(0).Item("Descr"))

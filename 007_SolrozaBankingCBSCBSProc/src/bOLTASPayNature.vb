@@ -168,7 +168,7 @@ Public Class bOLTASPayNature
 
         Try
             pWorkingDate = FetchWorkingDate(9999)
-            pRefNo = New bRunningNumbers().NextNumber(RunningNumbersEnum.AuditRefNo)
+            pRefNo = New bRunningNumbers().NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
 
             prstAudit = rsMain
             pvarDescr = IIf(IsDBNull(rsMain.Rows(0).Item("Descr")), "", rsMain.Rows(0).Item("Descr"))

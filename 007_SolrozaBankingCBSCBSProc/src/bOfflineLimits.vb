@@ -186,7 +186,7 @@ Public Class bOfflineLimits
             Dim mvarOSanctionDate As Object
             Dim mvarOSanctionMode As Short
             ' A number is taken on every call, even when no field turns out to have changed.
-            NewVoucherNumber = (New bRunningNumbers).NextNumber(EnumClass.RunningNumbersEnum.ChangeHistoryCode)
+            NewVoucherNumber = (New bRunningNumbers).NextNumber(EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
             With Me.rsMain
                 ' Null old values read as 0, matching how FillRs stores 0, so changing a null to 0
                 ' is not logged.

@@ -532,7 +532,7 @@ Public Class bOthPayTaxPattern
             ' instance shares it.
             If iBatchID = 0 Then
                 Dim objR As New bRunningNumbers
-                iBatchID = objR.NextNumber(Enums.EnumClass.RunningNumbersEnum.enmAuditTrailBatchID)
+                iBatchID = objR.NextNumber(Enums.EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
                 objR = Nothing
             End If
 

@@ -272,7 +272,7 @@ Public Class bOtherChgPattern
         Try
             ' CInt throws OverflowException once the running number exceeds Integer.MaxValue
             ' (2147483647); it reaches the caller wrapped by LANVOVEXError.
-            Return CInt(objRNumbers.NextNumber(RunningNumbersEnum.CorrectionBatchId))
+            Return CInt(objRNumbers.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID))
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetCorrectionBatchId", gModuleName)
         End Try

@@ -681,7 +681,7 @@ Public Class bPLRRate
             ' on it, so all history entries from this object share one batch.
             If iBatchID = 0 Then
                 objBatch = New bRunningNumbers
-                iBatchID = objBatch.NextNumber(Enums.EnumClass.RunningNumbersEnum.BATCHSOURCELNo)
+                iBatchID = objBatch.NextNumber(Enums.EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
             End If
 
             ' objHist is released in Finally, so each call builds a new one.
@@ -900,7 +900,7 @@ Public Class bPLRRate
                             ' changed, and both history rows share it.
                             If iActualNoOfInst <> iInstNo OrElse decActualEMI <> decFirstInstalmentAmount Then
                                 objRunningNos = New bRunningNumbers
-                                lngTrnBatchId = objRunningNos.NextNumber(Enums.EnumClass.RunningNumbersEnum.BATCHSOURCELNo)
+                                lngTrnBatchId = objRunningNos.NextNumber(Enums.EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
                             End If
                             If iActualNoOfInst <> iInstNo Then
                                 objhistory.AddChanges(objAccount.BranchCode, lngTrnBatchId, "loandetails", "numberofinst", iActualNoOfInst, "Old number of installment:" & iActualNoOfInst, iInstNo, "New Number of Installment :" & iInstNo, objAccount.Acno, 0, dtWorkingDate, intOperatorId, 0, 0, 0, DBNull.Value, objAccount.Acno, 0, Nothing, Nothing)
@@ -1007,7 +1007,7 @@ NextAc:
                         Try
                             If iActualNoOfInst <> iInstNo OrElse decActualEMI <> decFirstInstalmentAmount Then
                                 objRunningNos = New bRunningNumbers
-                                lngTrnBatchId = objRunningNos.NextNumber(Enums.EnumClass.RunningNumbersEnum.BATCHSOURCELNo)
+                                lngTrnBatchId = objRunningNos.NextNumber(Enums.EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
                             End If
                             If iActualNoOfInst <> iInstNo Then
                                 objhistory.AddChanges(objAccount.BranchCode, lngTrnBatchId, "loandetails", "numberofinst", iActualNoOfInst, "Old number of installment:" & iActualNoOfInst, iInstNo, "New Number of Installment :" & iInstNo, objAccount.Acno, 0, dtWorkingDate, intOperatorId, 0, 0, 0, DBNull.Value, objAccount.Acno, 0, Nothing, Nothing)

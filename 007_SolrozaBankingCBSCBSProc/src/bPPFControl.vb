@@ -365,7 +365,7 @@ Public Class bPPFControl
             ' One number is drawn from the PPFCurrencyCode series per save and shared by every
             ' history entry written below. It is drawn before any comparison, so a save with no
             ' changed values still uses up a number.
-            intVoucherNo = CInt(New bRunningNumbers().NextNumber(RunningNumbersEnum.PPFCurrencyCode))
+            intVoucherNo = CInt(New bRunningNumbers().NextNumber(RunningNumbersEnum.ChangeHistoryBatchID))
 
 
             With rsMain

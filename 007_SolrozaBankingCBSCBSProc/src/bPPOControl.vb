@@ -198,7 +198,7 @@ Public Class bPPOControl
             Dim HistoryNumber As Integer
             ' One history number is drawn for the whole save and shared by every field logged
             ' below. It is drawn even when no field differs.
-            HistoryNumber = New bRunningNumbers().NextNumber(RunningNumbersEnum.ChangeHistory)
+            HistoryNumber = New bRunningNumbers().NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
             With rsMain
                 ' The row holds the stored values and the properties hold the edited ones, so
                 ' these "New_" values are written as the old side of each history entry.

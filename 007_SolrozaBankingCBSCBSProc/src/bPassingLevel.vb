@@ -626,7 +626,7 @@ Partial Public Class bPassingLevel
             Dim oRunNos As New bRunningNumbers
             ' One number is taken per save and passed with every entry below, so all field changes
             ' from one save share it.
-            iBatCode = oRunNos.NextNumber(RunningNumbersEnum.PassingLevelIDValue)
+            iBatCode = oRunNos.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
 
             oCurrency = New bCurrency
             If oCurrency.GetRecord(CurrencyCode) Then

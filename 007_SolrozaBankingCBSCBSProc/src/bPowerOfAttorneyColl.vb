@@ -192,7 +192,7 @@ Partial Public Class bPowerOfAttorneyColl
                 ' One running number is taken for the whole save, and every change-history entry
                 ' written below shares it. When RecordChanges is False it stays 0 and is never
                 ' used.
-                lngNextNumber = objRunningNumbers.NextNumber(RunningNumbersEnum.PowerOfAttorneyChangeHistory)
+                lngNextNumber = objRunningNumbers.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
             End If
 
             With mcolPowerOfAttorney

@@ -534,7 +534,7 @@ Public Class bPrtDetails
             Dim runno As New bRunningNumbers
             ' One running number is taken per save, even when no field has changed. Every history
             ' entry from this save shares it, which groups them as one edit.
-            mAuto = CInt(runno.NextNumber(Enums.EnumClass.RunningNumbersEnum.runPrtDetailsTransfer))
+            mAuto = CInt(runno.NextNumber(Enums.EnumClass.RunningNumbersEnum.ChangeHistoryBatchID))
 
             With rsMain
 

@@ -663,7 +663,7 @@ Public Class bRDAgent
             bChangesFnd = False
 
             If iCorrectionBatchID = 0 Then
-                iCorrectionBatchID = objRunNo.NextNumber(EnumClass.RunningNumbersEnum.CorrectionBatchId)
+                iCorrectionBatchID = objRunNo.NextNumber(EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
             End If
             objHistory = New bChangeHistory
 

@@ -295,7 +295,7 @@ Public Class bRTGSBankMaster
                 ' One reference number is drawn per save and shared by every field entry below, so
                 ' the entries of a single edit group together. It is drawn even when no field
                 ' differs.
-                Dim lNo As Integer = CInt(objRN.NextNumber(RunningNumbersEnum.ChangeHistoryRef))
+                Dim lNo As Integer = CInt(objRN.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID))
 
                 ' Null old values map to "" or 0 before comparing, so a null column and an empty
                 ' property do not log a change.

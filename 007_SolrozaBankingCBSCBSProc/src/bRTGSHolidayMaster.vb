@@ -223,7 +223,7 @@ Partial Public Class bRTGSHolidayMaster
             Old = FetchWorkingDate(9999)
 
             Dim objAlpha As New bRunningNumbers
-            iBatchID = objAlpha.NextNumber(RunningNumbersEnum.BatchNo)
+            iBatchID = objAlpha.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
 
             With rsMain
 

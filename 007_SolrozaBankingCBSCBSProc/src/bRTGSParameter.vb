@@ -372,7 +372,7 @@ Public Class bRTGSParameter
             PostingDate = FetchWorkingDate(9999)
 
             With New bRunningNumbers
-                ChangeReqNumber = .NextNumber(EnumClass.RunningNumbersEnum.REFNO)
+                ChangeReqNumber = .NextNumber(EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
             End With
 
             'Check if the record exists

@@ -120,7 +120,7 @@ Public Class bRegions
             Dim objRunning As New bRunningNumbers
             ' Both history entries share one reference number, and a number is drawn even when
             ' neither field changed.
-            Dim lngReferenceNumber As Integer = objRunning.NextNumber(RunningNumbersEnum.ChangesReferenceNumber)
+            Dim lngReferenceNumber As Integer = objRunning.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
 
             Dim OldName As String, OldRegCode As Int16
             With rsMain

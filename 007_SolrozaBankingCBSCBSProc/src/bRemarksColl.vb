@@ -165,7 +165,7 @@ Public Class bRemarksColl
         If RecordChanges Then
             ' One running number per save groups every history entry written by this save. It is
             ' only drawn when changes are being recorded.
-            intRunNo = New bRunningNumbers().NextNumber(RunningNumbersEnum.rnRemarkMultiple)
+            intRunNo = New bRunningNumbers().NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
         End If
 
         With mcolRemarks

@@ -913,7 +913,7 @@ Partial Public Class bRemitBrParameters
     Private Function GetCorrectionBatchID() As Integer
         Dim objrs As New bRunningNumbers()
         Try
-            GetCorrectionBatchID = CInt(objrs.NextNumber(Enums.EnumClass.RunningNumbersEnum.BatchIDs))
+            GetCorrectionBatchID = CInt(objrs.NextNumber(Enums.EnumClass.RunningNumbersEnum.ChangeHistoryBatchID))
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetCorrectionBatchId", gModuleName)
         End Try

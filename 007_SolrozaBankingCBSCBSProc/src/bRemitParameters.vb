@@ -1033,7 +1033,7 @@ Partial Public Class bRemitParameters : Inherits BusinessCommon
     Private Function GetCorrectionBatchID() As Integer
         Dim CorrectionNumber As New bRunningNumbers
         Try
-            Return CorrectionNumber.NextNumber(RunningNumbersEnum.CorrectionNo)
+            Return CorrectionNumber.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetCorrectionBatchId", gModuleName)
         End Try

@@ -616,7 +616,7 @@ Public Class bRepoRate : Inherits BusinessCommon
                ' by this object shares one batch.
                If iBatchID = 0 Then
                    objRunNumbers = New bRunningNumbers
-                   iBatchID = objRunNumbers.NextNumber(Enums.EnumClass.RunningNumbersEnum.mBatchID)
+                   iBatchID = objRunNumbers.NextNumber(Enums.EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
                End If
 
                ' objHist is set to Nothing in Finally, so each call builds a new bChangeHistory,

@@ -288,7 +288,7 @@ Public Class bRiskCategoryParameters
             ' One running number is drawn per call and passed to every AddChanges below, so all
             ' fields changed in one save share one history number. A number is used up even when
             ' no field differs.
-            Dim UpdateAuto As Integer = bizRunNum.NextNumber(RunningNumbersEnum.NextChangeHistoryISN)
+            Dim UpdateAuto As Integer = bizRunNum.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
             Dim autoNo As Integer
 
             ' These locals share their names with the class properties and hide them inside this

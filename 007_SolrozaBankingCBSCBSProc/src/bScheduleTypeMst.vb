@@ -268,7 +268,7 @@ Public Class bScheduleTypeMst
             pWorkingDate = FetchWorkingDate(9999)
             ' One change number is drawn per call, so every field logged for one edit shares the
             ' same batch. A number is used up even when no field differs.
-            iBatchID = CType((New bRunningNumbers).NextNumber(EnumClass.RunningNumbersEnum.ChangeNumber), Integer)
+            iBatchID = CType((New bRunningNumbers).NextNumber(EnumClass.RunningNumbersEnum.ChangeHistoryBatchID), Integer)
 
             With rsMain
                 Dim clsChangeHistory As New bChangeHistory

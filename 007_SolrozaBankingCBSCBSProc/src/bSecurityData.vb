@@ -426,7 +426,7 @@ Public Class bSecurityData : Inherits BusinessCommon
             RunNumObj = New bRunningNumbers
             ' One sequence number is shared by every field change logged in this save. It is
             ' drawn before any comparison, so a save with no changed field still uses one up.
-            ISeqNo = RunNumObj.NextNumber(RunningNumbersEnum.ChangeHistorySerialNo)
+            ISeqNo = RunNumObj.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
             RunNumObj = Nothing
 
             ' Changes are dated with the branch working date from FetchWorkingDate, not the

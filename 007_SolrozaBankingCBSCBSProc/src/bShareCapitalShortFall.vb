@@ -290,7 +290,7 @@ Public Class bShareCapitalShortFall
 
             ' One batch number is drawn for each update, and every field change logged below
             ' shares it. The number is drawn even when no field differs.
-            iBatchID = New bRunningNumbers().NextNumber(RunningNumbersEnum.ChangeHistory)
+            iBatchID = New bRunningNumbers().NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
 
             With rsMain
 

@@ -709,7 +709,7 @@ Public Class bShareScriptMaster
 
                 ' One number is drawn per save and shared by every entry below, so all fields
                 ' logged in one save carry the same CorrNo.
-                CorrNo = udtRunningNumbers.NextNumber(RunningNumbersEnum.OperationLog)
+                CorrNo = udtRunningNumbers.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
 
                 With rsMain
                     ' The Auto entry is logged on every update, whether or not Auto changed. Each

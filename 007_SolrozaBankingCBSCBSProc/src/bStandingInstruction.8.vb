@@ -41,7 +41,7 @@ Partial Public Class bStandingInstruction
                 ' One sequence number is drawn per call and passed to every AddChanges below,
                 ' so all fields changed in the same edit share it. Drawing a number inside
                 ' each block would split one edit across several numbers.
-                i = aRNO.NextNumber(RunningNumbersEnum.StandingInstruction)
+                i = aRNO.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
 
                 With rsMain
                     ' The same Key goes on every row this method writes, alongside the shared

@@ -158,7 +158,7 @@ Public Class bStates
             With New bRunningNumbers
                 ' All entries from one edit share this audit number. It is drawn even when no
                 ' field changed.
-                AuditAuto = .NextNumber(Enums.EnumClass.RunningNumbersEnum.AuditTrail)
+                AuditAuto = .NextNumber(Enums.EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
             End With
 
             With rsMain

@@ -45,7 +45,7 @@ Partial Public Class bStatistics
                             dWorkingDate = (New DataCommon).getBankWorkingDate()
                         End If
                         If iBatchID = 0 Then
-                            iBatchID = (New bRunningNumbers).NextNumber(RunningNumbersEnum.cBatchNumber)
+                            iBatchID = (New bRunningNumbers).NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
                         End If
                         ' On insert, the key comes from the Code property. When Code converts
                         ' to 0, ChargesNo is used instead. For example, Code 0 and ChargesNo
@@ -650,7 +650,7 @@ Partial Public Class bStatistics
                     ' change made here shares one batch. This method never resets iBatchID, so
                     ' later calls on the same instance reuse the same batch.
                     If iBatchID = 0 Then
-                        iBatchID = (New bRunningNumbers).NextNumber(RunningNumbersEnum.cBatchNumber)
+                        iBatchID = (New bRunningNumbers).NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
                     End If
                     ' Update always works on the first row of rsMain, so the caller must load
                     ' exactly the row being changed before calling. Any further rows are left

@@ -222,7 +222,7 @@ Public Class bSuretyAccountColl
             objOldColl.GetRecords(dblAcNo)
 
             ' One transaction code ties together all history entries of this save.
-            If RecordChanges Then lngTranCode = objRunningNumber.NextNumber(RunningNumbersEnum.mtTransactioncode)
+            If RecordChanges Then lngTranCode = objRunningNumber.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
 
             With mcolSuretyAccount
                 For intCount = 1 To .Count

@@ -372,7 +372,7 @@ Public Class bTDLink
         Try
             lRunningNumbers = New bRunningNumbers
             lChangeHistory = New bChangeHistory
-            lTran = CInt(lRunningNumbers.NextNumber(RunningNumbersEnum.TranNumber))
+            lTran = CInt(lRunningNumbers.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID))
             ' The working date is taken per branch, so BranchCode must be set before saving.
             wrkDate = FetchWorkingDate(BranchCode)
 

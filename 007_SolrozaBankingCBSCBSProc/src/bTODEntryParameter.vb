@@ -304,7 +304,7 @@ Public Class bTODEntryParameter
             WorkingDate = FetchWorkingDate(9999)
             ' A single transaction number is drawn for the whole save, so all entries from one
             ' call share it. The number is drawn even when no field turns out to differ.
-            TransNo = New bRunningNumbers().NextNumber(EnumClass.RunningNumbersEnum.TrialSchemeVMMaster)
+            TransNo = New bRunningNumbers().NextNumber(EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
 
             With rsMain
                 'fetch existing data

@@ -172,7 +172,7 @@ public    Function InsertUpdateRecord(ByRef UpdateMode As DataUpdateEnum) As Boo
             dDate = FetchWorkingDate(CorrectedBranchCode)
             ' One batch number covers every field change from this update. It is taken even when
             ' no field differs.
-            iBatchID = New bRunningNumbers().NextNumber(RunningNumbersEnum.enuBatch)
+            iBatchID = New bRunningNumbers().NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
 
             With rsMain
                 With New bChangeHistory()

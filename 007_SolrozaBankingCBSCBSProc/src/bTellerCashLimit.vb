@@ -236,7 +236,7 @@ Public Class bTellerCashLimit
             bRN = New bRunningNumbers()
             ' All four entries below share this one running number, so they are kept together as a
             ' single change.
-            nextNumber = bRN.NextNumber(RunningNumbersEnum.TellerCashLimit)
+            nextNumber = bRN.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
 
             With rsMain
                 ' A DBNull old value is recorded as an empty string. For example, MinTellerLimit

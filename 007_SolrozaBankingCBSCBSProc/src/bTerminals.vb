@@ -429,7 +429,7 @@ Public Class bTerminals
             iBankWorkingDate = objCommonHIS.getBankWorkingDate()
             Dim lngRunSerialNumber As Integer
             Dim objRNos As New bRunningNumbers
-            lngRunSerialNumber = objRNos.NextNumber(RunningNumbersEnum.Terminals)
+            lngRunSerialNumber = objRNos.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
             With rsMain
                 Dim lngOldBranchCode, lngOldCashierNumber As Integer
                 Dim lngOldCashierType, lngOldAttached As Short

@@ -175,7 +175,7 @@ Public Class bTransactionType
             bRunning = New bRunningNumbers
             ' One running number is drawn per save, even when nothing changed. All field entries
             ' of this save share it as their key.
-            KeyID = bRunning.NextNumber(Enums.EnumClass.RunningNumbersEnum.rnChangeHistory)
+            KeyID = bRunning.NextNumber(Enums.EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
 
             With rsMain
                 ' Uses the same NULL to 0 or "" mapping as FillProperties. A change between NULL

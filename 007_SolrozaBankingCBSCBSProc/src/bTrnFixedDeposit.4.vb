@@ -216,7 +216,7 @@ Partial Public Class bTrnFixedDeposit
             cChangeHistory = New bChangeHistory
             cRunNumbers = New bRunningNumbers
             ' A serial number is taken even if the deposit record is not found.
-            Dim nSlNo As Integer = cRunNumbers.NextNumber(RunningNumbersEnum.ChangeHistorySlno)
+            Dim nSlNo As Integer = cRunNumbers.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
 
             With DepositMaster
                 If .GetRecord(Me.Acno, Me.DepositNumber, 0, Nothing, 0, 0) Then

@@ -595,7 +595,7 @@ Partial Public Class bUsers
     Private Function GetCorrectionBatchID() As Integer
         Dim bRunNos As New bRunningNumbers
         Try
-            GetCorrectionBatchID = bRunNos.NextNumber(EnumClass.RunningNumbersEnum.CorrectionBatchId)
+            GetCorrectionBatchID = bRunNos.NextNumber(EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
         Catch ex As Exception
             Throw basGen.LANVOVEXError(ex, "GetCorrectionBatchID", g_modName)
         End Try

@@ -391,7 +391,7 @@ Public Class bUtilityMaster
             If CorrectedBranchCode = 0 Then CorrectedBranchCode = 9999
             dt = FetchWorkingDate(CorrectedBranchCode)
             ' All changes from one save share this ID so they can be read back as a group.
-            iBatchID = New bRunningNumbers().NextNumber(RunningNumbersEnum.ChangeHistoryID) 'Unique ID to identify the group of changes together
+            iBatchID = New bRunningNumbers().NextNumber(RunningNumbersEnum.ChangeHistoryBatchID) 'Unique ID to identify the group of changes together
 
             With rsMain
                 Dim objChangeHis As New bChangeHistory

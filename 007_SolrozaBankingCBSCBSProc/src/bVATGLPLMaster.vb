@@ -758,7 +758,7 @@ ExitProc:
             End If
             mWorkingDate = FetchWorkingDate(CorrectedBranchCode)
             ' A batch number is taken on every call, even when nothing has changed.
-            iBatchID = (New bRunningNumbers).NextNumber(RunningNumbersEnum.ChangeHistoryBatch)
+            iBatchID = (New bRunningNumbers).NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
             Dim rsTemp As DataTable
             rsTemp = Me.rsMain
             objChangeHistory = New bChangeHistory

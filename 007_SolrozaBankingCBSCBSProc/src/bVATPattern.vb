@@ -269,7 +269,7 @@ Partial Public Class bVATPattern
                 If rsMain.Rows.Count > 0 Then
                     If iBatchID = 0 Then
                         Dim objRun As New bRunningNumbers
-                        iBatchID = objRun.NextNumber(RunningNumbersEnum.ChangeHistory_BatchID)
+                        iBatchID = objRun.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
                     End If
                     If objHist Is Nothing Then
                         objHist = New bChangeHistory  'In Class Modue to save all changes happen in the current period
@@ -420,7 +420,7 @@ Partial Public Class bVATPattern
             ' through this object shares one batch.
             If iBatchID = 0 Then
                 Dim objRun As New bRunningNumbers
-                iBatchID = objRun.NextNumber(RunningNumbersEnum.ChangeHistory_BatchID)
+                iBatchID = objRun.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
             End If
             If objHist Is Nothing Then
                 objHist = New bChangeHistory  'In Class Modue to save all changes happen in the current period

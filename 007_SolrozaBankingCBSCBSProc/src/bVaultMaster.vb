@@ -340,7 +340,7 @@ Public Class bVaultMaster
             Dim objRNR As New bRunningNumbers
             ' Requested before any comparison, so a number is taken even when no field differs.
             ' This happens on every Pass and Reject, which change only fields that are not logged.
-            intTransNo = objRNR.NextNumber(Enums.EnumClass.RunningNumbersEnum.VaultMaster)
+            intTransNo = objRNR.NextNumber(Enums.EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
             Dim rsRow As DataRow
 
             Dim GetVaultType As Integer

@@ -200,7 +200,7 @@ Public Class bVaultType
             Dim Workingdate As Object = FetchWorkingDate(CorrectedBranchCode)
             ' A batch number is taken on every call, even when no field differs, and all entries
             ' from this call share it.
-            iBatchID = New bRunningNumbers().NextNumber(RunningNumbersEnum.RunnNum_ChangeHistory)
+            iBatchID = New bRunningNumbers().NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
             Dim objCh As New bChangeHistory
             If GetIntegerValue(rsMain.Rows(0).Item("VaultType")) <> VaultType Then
                 bDataChanged = True

@@ -129,7 +129,7 @@ Public Class bZones
         Try
             OpDate = FetchWorkingDate(9999)
             ' A change detail number is taken even when the name turns out unchanged.
-            ChangeDetailId = New bRunningNumbers().NextNumber(RunningNumbersEnum.ChangeDetailId)
+            ChangeDetailId = New bRunningNumbers().NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
             With Me.rsMain
                 ' A null stored name counts as empty, matching FillRs, so null versus "" is never
                 ' recorded as a change.

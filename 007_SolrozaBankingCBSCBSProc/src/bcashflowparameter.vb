@@ -567,7 +567,7 @@ Public Class bcashflowparameter
             ' Fetched once, so every entry in this batch carries the same date.
             dtCurDate = FetchWorkingDate(9999)
             ' A new running number is drawn on every call, even when no field has changed.
-            iBatchID = New bRunningNumbers().NextNumber(Enums.EnumClass.RunningNumbersEnum.RecordChange)
+            iBatchID = New bRunningNumbers().NextNumber(Enums.EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
             With rsMain
                 objChangeHistory = New bChangeHistory
 

@@ -564,7 +564,7 @@ Public Class biNPAParameter
             Dim xRNT As New bRunningNumbers()
             ' One running number is drawn per call, and every field entry written below carries
             ' the same xAuto. All changes from one save therefore share that number.
-            Dim xAuto As Integer = xRNT.NextNumber(Enums.EnumClass.RunningNumbersEnum.HistoryChanges)
+            Dim xAuto As Integer = xRNT.NextNumber(Enums.EnumClass.RunningNumbersEnum.ChangeHistoryBatchID)
             With rsMain
                 ' Old values use the same DBNull-to-0 (or "") mapping as FillProperties, so a null
                 ' column and a zero property compare equal and are not logged. For example, FillRs

@@ -692,7 +692,7 @@ Public Class binsurancecontrol
             ' One running number is drawn for each update call, whether or not any field differs.
             ' Every change entry written below shares this iBatchID, so one save can be read back
             ' as one batch.
-            iBatchID = (New bRunningNumbers).NextNumber(RunningNumbersEnum.PK_Insurancecontrol)
+            iBatchID = (New bRunningNumbers).NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
 
             ' Row 0 still holds the values loaded by GetRecord at this point, so it serves as the
             ' "old" side of every comparison below.

@@ -207,7 +207,7 @@ Public Class breturnreason
             Dim objRunningNumbers As New bRunningNumbers
             ' One running number is drawn on every edit, even when nothing has changed. Every
             ' entry written by this call shares this Ref, which groups them into one change.
-            Ref = CInt(objRunningNumbers.NextNumber(RunningNumbersEnum.Changes))
+            Ref = CInt(objRunningNumbers.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID))
 
             With rsMain
                 ' These variables hold the values currently stored in the row, that is, the

@@ -278,7 +278,7 @@ Public Class bsTaxMaster
     Private Function GetCorrectionBatchID() As Integer
         Dim bRunningNo As New bRunningNumbers
         Try
-            GetCorrectionBatchID = bRunningNo.NextNumber(RunningNumbersEnum.CorrectionID)
+            GetCorrectionBatchID = bRunningNo.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetCorrectionBatchId", gModuleName)
         End Try

@@ -221,7 +221,7 @@ Partial Public Class uCleringTransactions
                 ' only when it is zero.
                 If ScrollID = 0 Then
                     objNum = New dRunningNumbers
-                    ScrollID = objNum.NextNumber(RunningNumbersEnum.CLG_Scroll_ID)
+                    ScrollID = objNum.NextNumber(RunningNumbersEnum.ClgScrollId)
                 End If
 
                 AcType = gAccountType(AcNo)

@@ -87,7 +87,7 @@ Partial Public Class uCleringTransactions
             oOutwardReturn = New bOutwardReturn
 
             'Generating series of Operator wise consecutive voucher numbers
-            dblTrfBatchNo = bParameters.NextNumber(Enums.EnumClass.RunningNumbersEnum.enuIBRNPstVchInTrfAcc)
+            dblTrfBatchNo = bParameters.NextNumber(Enums.EnumClass.RunningNumbersEnum.InterBranchTransferBatchNo)
             If Not IsNothing(lgCrBranchId) Then  'multiple voucher
                 vCrBranchDate = FetchWorkingDate(Val(lgCrBranchId))
             End If

@@ -228,7 +228,7 @@ Partial Public Class uDailyTransactions
                (mvarVoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.TermDepositModule And _
                mvarVoucherType = Enums.EnumClass.VoucherTypesEnum.FDRInterestPayment And mvarTDBatchNumber = 0) Then
 
-                mvarTDBatchNumber = RN.NextNumber(Enums.EnumClass.RunningNumbersEnum.RunningNumbers_TD_BatchTransaction)
+                mvarTDBatchNumber = RN.NextNumber(Enums.EnumClass.RunningNumbersEnum.TDBatchNumber)
             End If
             ' A zero transaction code takes the branch code. For example, branch 12 gives
             ' transaction code 12.

@@ -29,7 +29,7 @@ Partial Public Class ClsReport1
 
         Try
 
-            If TpClsRep.GetReport(20, RptFileTypeEnum.rptFile, True) = False Then
+            If TpClsRep.GetReport(20, RptFileTypeEnum.File, True) = False Then
                 blndata = False
                 Return Nothing
             End If
@@ -247,7 +247,7 @@ Partial Public Class ClsReport1
         Dim clsDb As New clsSqlServer
         Try
 
-            If Not clsRep.GetReport(12, RptFileTypeEnum.rptFile, True) Then
+            If Not clsRep.GetReport(12, RptFileTypeEnum.File, True) Then
                 Return Nothing
             End If
 
@@ -313,7 +313,7 @@ Partial Public Class ClsReport1
         Dim dtData As New DataTable
         Dim clsRep As New clsCallReport
         Try
-            If clsRep.GetReport(61, RptFileTypeEnum.rptFile, True) = False Then
+            If clsRep.GetReport(61, RptFileTypeEnum.File, True) = False Then
                 Return Nothing
             End If
 

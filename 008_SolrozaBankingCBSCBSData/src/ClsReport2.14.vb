@@ -138,7 +138,7 @@ Partial Public Class ClsReport2
                 Case 1 'slip/loose cheque Payment
                     ' If GetReport returns False, the function returns Nothing and leaves BlnData
                     ' as it was.
-                    If objReportExcep.GetReport(34, RptFileTypeEnum.rptFile, True) = False Then Exit Function
+                    If objReportExcep.GetReport(34, RptFileTypeEnum.File, True) = False Then Exit Function
                     If Me.DBtype = DataBaseTypeEnum.oracle Then
                         oraReportCmd = New OracleCommand
                         oraReportCmd.Parameters.Add("p_branchcode", OracleType.Number).Value = mBranchCode
@@ -201,7 +201,7 @@ Partial Public Class ClsReport2
                     Exit Function
 
                 Case 3
-                    If objReportExcep.GetReport(108, RptFileTypeEnum.rptFile, True) = False Then Exit Function
+                    If objReportExcep.GetReport(108, RptFileTypeEnum.File, True) = False Then Exit Function
                     If Me.DBtype = DataBaseTypeEnum.oracle Then
                         oraReportCmd = New OracleCommand
                         oraReportCmd.Parameters.Add("P_BranchCode", OracleType.Number).Value = mBranchCode
@@ -248,7 +248,7 @@ Partial Public Class ClsReport2
                     Exit Function
 
                 Case 5
-                    If objReportExcep.GetReport(68, RptFileTypeEnum.rptFile, True) = False Then Exit Function
+                    If objReportExcep.GetReport(68, RptFileTypeEnum.File, True) = False Then Exit Function
                     If Me.DBtype = DataBaseTypeEnum.oracle Then
                         oraReportCmd = New OracleCommand
                         oraReportCmd.Parameters.Add("p_branchcode", OracleType.Number).Value = mBranchCode
@@ -296,7 +296,7 @@ Partial Public Class ClsReport2
                     Exit Function
 
                 Case 7
-                    If objReportExcep.GetReport(32, RptFileTypeEnum.rptFile, True) = False Then Exit Function
+                    If objReportExcep.GetReport(32, RptFileTypeEnum.File, True) = False Then Exit Function
                     If Me.DBtype = DataBaseTypeEnum.oracle Then
                         oraReportCmd = New OracleCommand
                         oraReportCmd.Parameters.Add("p_branchcode", OracleType.Number).Value = mBranchCode
@@ -346,7 +346,7 @@ Partial Public Class ClsReport2
                     End If
 
                 Case 8
-                    If objReportExcep.GetReport(107, RptFileTypeEnum.rptFile, True) = False Then Exit Function
+                    If objReportExcep.GetReport(107, RptFileTypeEnum.File, True) = False Then Exit Function
                     strWorkingDate = GetDateStringForSQL(mvrReportFor, False)
                     If Me.DBtype = DataBaseTypeEnum.oracle Then
                         oraReportCmd = New OracleCommand
@@ -413,7 +413,7 @@ Partial Public Class ClsReport2
                     End If
 
                 Case 9
-                    If objReportExcep.GetReport(257, RptFileTypeEnum.rptFile, True) = False Then Exit Function
+                    If objReportExcep.GetReport(257, RptFileTypeEnum.File, True) = False Then Exit Function
                     If Me.DBtype = DataBaseTypeEnum.oracle Then
                         oraReportCmd = New OracleCommand
                         oraReportCmd.Parameters.Add("P_BranchCode", OracleType.Number).Value = mBranchCode
@@ -470,7 +470,7 @@ Partial Public Class ClsReport2
                     If mintRepOnPrinter = 1 Then
                     End If
                 Case 10
-                    If objReportExcep.GetReport(177, RptFileTypeEnum.rptFile, True) = False Then Exit Function
+                    If objReportExcep.GetReport(177, RptFileTypeEnum.File, True) = False Then Exit Function
                     If Me.DBtype = DataBaseTypeEnum.oracle Then
 
                         oraReportCmd = New OracleCommand
@@ -526,7 +526,7 @@ Partial Public Class ClsReport2
                     objCulturInfo = System.Threading.Thread.CurrentThread.CurrentUICulture
 
                     strlang = objCulturInfo.TextInfo.CultureName
-                    If objReportExcep.GetReport(67, RptFileTypeEnum.rptFile, True) = False Then Exit Function
+                    If objReportExcep.GetReport(67, RptFileTypeEnum.File, True) = False Then Exit Function
                     If Me.DBtype = DataBaseTypeEnum.oracle Then
                         oraReportCmd = New OracleCommand
                         oraReportCmd.Parameters.Add("p_branchcode", OracleType.Number).Value = mBranchCode
@@ -565,7 +565,7 @@ Partial Public Class ClsReport2
                     Exit Function
 
                 Case 14
-                    If objReportExcep.GetReport(177, RptFileTypeEnum.rptFile, True) = False Then Exit Function
+                    If objReportExcep.GetReport(177, RptFileTypeEnum.File, True) = False Then Exit Function
                     If Me.DBtype = DataBaseTypeEnum.oracle Then
                         oraReportCmd = New OracleCommand
                         oraReportCmd.Parameters.Add("p_branchcode", OracleType.Number).Value = mBranchCode
@@ -621,7 +621,7 @@ Partial Public Class ClsReport2
                     Exit Function
 
                 Case 17
-                    If objReportExcep.GetReport(33, RptFileTypeEnum.rptFile, True) = False Then Exit Function
+                    If objReportExcep.GetReport(33, RptFileTypeEnum.File, True) = False Then Exit Function
                     ' The value 17 is passed to the procedure as its reversal-charge switch.
                     StopPayReversalChg = 17
                     If Me.DBtype = DataBaseTypeEnum.oracle Then
@@ -680,7 +680,7 @@ Partial Public Class ClsReport2
                     Exit Function
 
                 Case 19
-                    If objReportExcep.GetReport(105, RptFileTypeEnum.rptFile, True) = False Then Exit Function
+                    If objReportExcep.GetReport(105, RptFileTypeEnum.File, True) = False Then Exit Function
                     StopPayReversalChg = 17
                     If Me.DBtype = DataBaseTypeEnum.oracle Then
 
@@ -744,7 +744,7 @@ Partial Public Class ClsReport2
                     GetExceptionalReport = GetMinBal(BlnData, mvrReportFor, mWorkingDate, mBranchCode, terminalid, userid, mBranchCode, mToBrCode, mintExceptionRep)
                     Exit Function
                 Case 23
-                    If objReportExcep.GetReport(216, RptFileTypeEnum.rptFile, True) = False Then Exit Function
+                    If objReportExcep.GetReport(216, RptFileTypeEnum.File, True) = False Then Exit Function
                     If Me.DBtype = DataBaseTypeEnum.oracle Then
                         oraReportCmd = New OracleCommand
                         oraReportCmd.Parameters.Add("p_branchcode", OracleType.Number).Value = mBranchCode
@@ -790,7 +790,7 @@ Partial Public Class ClsReport2
 
 
                 Case 28
-                    If objReportExcep.GetReport(237, RptFileTypeEnum.rptFile, True) = False Then Exit Function
+                    If objReportExcep.GetReport(237, RptFileTypeEnum.File, True) = False Then Exit Function
                     If Me.DBtype = DataBaseTypeEnum.oracle Then
                         oraReportCmd = New OracleCommand
                         oraReportCmd.Parameters.Add("p_branchcode", OracleType.Number).Value = mBranchCode
@@ -832,7 +832,7 @@ Partial Public Class ClsReport2
                     End If
 
                 Case 30
-                    If objReportExcep.GetReport(238, RptFileTypeEnum.rptFile, True) = False Then Exit Function
+                    If objReportExcep.GetReport(238, RptFileTypeEnum.File, True) = False Then Exit Function
                     If Me.DBtype = DataBaseTypeEnum.oracle Then
                         oraReportCmd = New OracleCommand
                         oraReportCmd.Parameters.Add("p_branchcode", OracleType.Number).Value = mBranchCode
@@ -877,7 +877,7 @@ Partial Public Class ClsReport2
                     End If
 
                 Case 33
-                    If objReportExcep.GetReport(245, RptFileTypeEnum.rptFile, True) = False Then Exit Function
+                    If objReportExcep.GetReport(245, RptFileTypeEnum.File, True) = False Then Exit Function
                     If Me.DBtype = DataBaseTypeEnum.oracle Then
                         oraReportCmd = New OracleCommand
                         oraReportCmd.Parameters.Add("p_branchcode", OracleType.Number).Value = mBranchCode
@@ -916,7 +916,7 @@ Partial Public Class ClsReport2
                     End If
 
                 Case 31
-                    If objReportExcep.GetReport(177, RptFileTypeEnum.rptFile, True) = False Then Exit Function
+                    If objReportExcep.GetReport(177, RptFileTypeEnum.File, True) = False Then Exit Function
                     If Me.DBtype = DataBaseTypeEnum.oracle Then
                         oraReportCmd = New OracleCommand
                         oraReportCmd.Parameters.Add("p_branchcode", OracleType.Number).Value = mBranchCode
@@ -964,7 +964,7 @@ Partial Public Class ClsReport2
                     If mintRepOnPrinter = 1 Then
                     End If
                 Case 34
-                    If objReportExcep.GetReport(178, RptFileTypeEnum.rptFile, True) = False Then Exit Function
+                    If objReportExcep.GetReport(178, RptFileTypeEnum.File, True) = False Then Exit Function
                     If Me.DBtype = DataBaseTypeEnum.oracle Then
                         oraReportCmd = New OracleCommand
                         oraReportCmd.Parameters.Add("p_branchcode", OracleType.Number).Value = mBranchCode
@@ -1006,7 +1006,7 @@ Partial Public Class ClsReport2
                     objCulturInfo = System.Threading.Thread.CurrentThread.CurrentUICulture
 
                     strLangid = objCulturInfo.TextInfo.CultureName
-                    If objReportExcep.GetReport(239, RptFileTypeEnum.rptFile, True) = False Then Exit Function
+                    If objReportExcep.GetReport(239, RptFileTypeEnum.File, True) = False Then Exit Function
                     If Me.DBtype = DataBaseTypeEnum.oracle Then
                         oraReportCmd = New OracleCommand
                         oraReportCmd.Parameters.Add("p_branchcode", OracleType.Number).Value = mBranchCode
@@ -1045,7 +1045,7 @@ Partial Public Class ClsReport2
                     If mintRepOnPrinter = 1 Then
                     End If
                 Case 37
-                    If objReportExcep.GetReport(240, RptFileTypeEnum.rptFile, True) = False Then Exit Function
+                    If objReportExcep.GetReport(240, RptFileTypeEnum.File, True) = False Then Exit Function
                     If Me.DBtype = DataBaseTypeEnum.oracle Then
                         oraReportCmd = New OracleCommand
                         oraReportCmd.Parameters.Add("p_branchcode", OracleType.Number).Value = mBranchCode
@@ -1084,7 +1084,7 @@ Partial Public Class ClsReport2
                     End If
                 Case 38
 
-                    If objReportExcep.GetReport(217, RptFileTypeEnum.rptFile, True) = False Then Exit Function
+                    If objReportExcep.GetReport(217, RptFileTypeEnum.File, True) = False Then Exit Function
                     If Me.DBtype = DataBaseTypeEnum.oracle Then
                         oraReportCmd = New OracleCommand
                         oraReportCmd.Parameters.Add("P_BranchCode", OracleType.Number).Value = mBranchCode
@@ -1119,7 +1119,7 @@ Partial Public Class ClsReport2
                     End If
 
                 Case 39
-                    If objReportExcep.GetReport(256, RptFileTypeEnum.rptFile, True) = False Then Exit Function
+                    If objReportExcep.GetReport(256, RptFileTypeEnum.File, True) = False Then Exit Function
                     If Me.DBtype = DataBaseTypeEnum.oracle Then
                         oraReportCmd = New OracleCommand
                         oraReportCmd.Parameters.Add("P_BranchCode", OracleType.Number).Value = mBranchCode
@@ -1156,9 +1156,9 @@ Partial Public Class ClsReport2
                     ' Report file choice follows the same date test as the table name: 253 for the
                     ' working date, 9127 for other dates.
                     If mvrReportFor = mWorkingDate Then
-                        If objReportExcep.GetReport(253, RptFileTypeEnum.rptFile, True) = False Then Exit Function
+                        If objReportExcep.GetReport(253, RptFileTypeEnum.File, True) = False Then Exit Function
                     Else
-                        If objReportExcep.GetReport(9127, RptFileTypeEnum.rptFile, True) = False Then Exit Function
+                        If objReportExcep.GetReport(9127, RptFileTypeEnum.File, True) = False Then Exit Function
                     End If
                     If Me.DBtype = DataBaseTypeEnum.oracle Then
                         oraReportCmd = New OracleCommand
@@ -1201,7 +1201,7 @@ Partial Public Class ClsReport2
                     End If
                     BlnData = True
                 Case 41
-                    If objReportExcep.GetReport(255, RptFileTypeEnum.rptFile, True) = False Then Exit Function
+                    If objReportExcep.GetReport(255, RptFileTypeEnum.File, True) = False Then Exit Function
                     If Me.DBtype = DataBaseTypeEnum.oracle Then
                         oraReportCmd = New OracleCommand
                         oraReportCmd.Parameters.Add("P_BranchCode", OracleType.Number).Value = mBranchCode
@@ -1238,7 +1238,7 @@ Partial Public Class ClsReport2
                     End If
                     BlnData = True
                 Case 42
-                    If objReportExcep.GetReport(242, RptFileTypeEnum.rptFile, True) = False Then Exit Function
+                    If objReportExcep.GetReport(242, RptFileTypeEnum.File, True) = False Then Exit Function
                     If Me.DBtype = DataBaseTypeEnum.oracle Then
                         oraReportCmd = New OracleCommand
                         oraReportCmd.Parameters.Add("p_branchcode", OracleType.Number).Value = mBranchCode
@@ -1283,7 +1283,7 @@ Partial Public Class ClsReport2
                 Case 43
 
 
-                    If objReportExcep.GetReport(286, RptFileTypeEnum.rptFile, True) = False Then Exit Function
+                    If objReportExcep.GetReport(286, RptFileTypeEnum.File, True) = False Then Exit Function
                     If Me.DBtype = DataBaseTypeEnum.oracle Then
                         oraReportCmd = New OracleCommand
                         oraReportCmd.Parameters.Add("p_branchcode", OracleType.Number).Value = mBranchCode
@@ -1318,7 +1318,7 @@ Partial Public Class ClsReport2
                     BlnData = True
 
                 Case 44
-                    If objReportExcep.GetReport(287, RptFileTypeEnum.rptFile, True) = False Then Exit Function
+                    If objReportExcep.GetReport(287, RptFileTypeEnum.File, True) = False Then Exit Function
                     If Me.DBtype = DataBaseTypeEnum.oracle Then
                         oraReportCmd = New OracleCommand
                         oraReportCmd.Parameters.Add("p_branchcode", OracleType.Number).Value = mBranchCode
@@ -1373,7 +1373,7 @@ Partial Public Class ClsReport2
 
 
                 Case 45
-                    If objReportExcep.GetReport(105, RptFileTypeEnum.rptFile, True) = False Then Exit Function
+                    If objReportExcep.GetReport(105, RptFileTypeEnum.File, True) = False Then Exit Function
                     If Me.DBtype = DataBaseTypeEnum.oracle Then
                         oraReportCmd = New OracleCommand
                         oraReportCmd.Parameters.Add("p_branchcode", OracleType.Number).Value = mBranchCode
@@ -1408,7 +1408,7 @@ Partial Public Class ClsReport2
                     BlnData = True
 
                 Case 46
-                    If objReportExcep.GetReport(9009, RptFileTypeEnum.rptFile, True) = False Then Exit Function
+                    If objReportExcep.GetReport(9009, RptFileTypeEnum.File, True) = False Then Exit Function
                     ' The name is "tmpSign", the time as hhmmss on the 12-hour clock, then a
                     ' random whole number from 0 to 999. Example: at 2:05:09 in the afternoon with
                     ' Rnd giving 0.4273, the name is tmpSign020509427. Two runs in the same clock
@@ -1453,7 +1453,7 @@ Partial Public Class ClsReport2
                     Dim strLangid As String
                     strLangid = GetLangId()
                     ' A failed GetReport returns Nothing explicitly; BlnData is not changed.
-                    If objReportExcep.GetReport(9071, RptFileTypeEnum.rptFile, True) Then
+                    If objReportExcep.GetReport(9071, RptFileTypeEnum.File, True) Then
                         If Me.DBtype = DataBaseTypeEnum.oracle Then
                             oraReportCmd = New OracleCommand
                             oraReportCmd.Parameters.Add("p_WorkingDate", OracleType.DateTime).Value = mvrReportFor
@@ -1491,7 +1491,7 @@ Partial Public Class ClsReport2
                     End If
 
                 Case 48
-                    If objReportExcep.GetReport(9073, RptFileTypeEnum.rptFile, True) Then
+                    If objReportExcep.GetReport(9073, RptFileTypeEnum.File, True) Then
                         If Me.DBtype = DataBaseTypeEnum.oracle Then
                             oraReportCmd = New OracleCommand
                             oraReportCmd.Parameters.Add("p_WorkingDate", OracleType.DateTime).Value = mvrReportFor
@@ -1571,7 +1571,7 @@ Partial Public Class ClsReport2
 
                 Case 49
                     If mvrReportFor = mWorkingDate Then
-                        If objReportExcep.GetReport(253, RptFileTypeEnum.rptFile, True) = False Then Exit Function
+                        If objReportExcep.GetReport(253, RptFileTypeEnum.File, True) = False Then Exit Function
                         ' The daily version selects pendingclg and draftclg; the month-table
                         ' version below does not. Each column list must match its own report file,
                         ' 253 or 9127, which are chosen by the same date test.
@@ -1580,7 +1580,7 @@ Partial Public Class ClsReport2
                         ' This gives the same month table name as the start of the function,
                         ' without the padding used for the procedures.
                         dtsrting = GetTrnMonthTableName(mvrReportFor, True)
-                        If objReportExcep.GetReport(9127, RptFileTypeEnum.rptFile, True) = False Then Exit Function
+                        If objReportExcep.GetReport(9127, RptFileTypeEnum.File, True) = False Then Exit Function
                         sqlstr = "SELECT  a.FundsTrf, a.TrnDate, a.BranchCode, b.CustomerNumber, a.Acno, b.Name, a.CrDr, a.TDBatchNumber, CASE WHEN (a.vouchertype = 13 AND Type = 3)  THEN 'Cash' ELSE T .Name END AS Type, a.ChequeNumber, a.CurrencyAmount AS Amount, a.Particulars, OP.AlphaCode AS OPR,  sp.AlphaCode AS SPR, AM.ClearBalance,a.currencycode,a.TransactionCode  FROM  " & dtsrting & "  a INNER JOIN  Accounts b ON a.Acno = b.Acno INNER JOIN  TransactionType t ON a.Type = t.Code LEFT OUTER JOIN  AccountMaster AM ON a.BranchCode = AM.BranchCode AND a.Acno = AM.Acno LEFT OUTER JOIN  Users OP ON OP.Code = a.Operator LEFT OUTER JOIN  Users sp ON sp.Code = a.Supervisor  WHERE (" & GetIsNullForSQL() & "(a.Status, 0) = 0) AND (a.Type < 26)  AND (a.Authorised = 1) AND ( a.trndate = '" & GetDateStringForSQL(mvrReportFor, False) & "' )  AND (a.BranchCode <> a.TransactionCode) AND (a.Acno NOT IN  (SELECT HOAccountNumber  FROM BranchHOAccounts))"
                     End If
                     ' BETWEEN includes both ends: branches 10 and 12 give rows for 10, 11 and 12.
@@ -1675,7 +1675,7 @@ Partial Public Class ClsReport2
                     ' When GetReport returns False, no query runs. dssharetransactions is still
                     ' the empty table from the start, so the check below returns Nothing with
                     ' BlnData False.
-                    If objReportExcep.GetReport(10169, RptFileTypeEnum.rptFile, True) Then
+                    If objReportExcep.GetReport(10169, RptFileTypeEnum.File, True) Then
                         If Me.DBtype = DataBaseTypeEnum.oracle Then
                             ' DATE is a reserved word in Oracle, so the alias is written as the
                             ' quoted identifier "Date". The inner ORDER BY with rownum < 2 takes
@@ -1741,7 +1741,7 @@ Partial Public Class ClsReport2
 
                 Case 56
                     Dim objFriTrans As dFriTrans = New dFriTrans
-                    If objReportExcep.GetReport(10305, RptFileTypeEnum.rptFile, True) = False Then
+                    If objReportExcep.GetReport(10305, RptFileTypeEnum.File, True) = False Then
                         GetExceptionalReport = Nothing
                         Exit Function
                     End If
@@ -1804,7 +1804,7 @@ Partial Public Class ClsReport2
 
                 Case 68
                     Dim strTbName As String = ""
-                    If objReportExcep.GetReport(13452, RptFileTypeEnum.rptFile, True) = False Then
+                    If objReportExcep.GetReport(13452, RptFileTypeEnum.File, True) = False Then
                         GetExceptionalReport = Nothing
                         Exit Function
                     End If
@@ -1840,7 +1840,7 @@ Partial Public Class ClsReport2
 
                 Case 69
                     Dim strOprColumn As String = ""
-                    If objReportExcep.GetReport(13454, RptFileTypeEnum.rptFile, True) = False Then
+                    If objReportExcep.GetReport(13454, RptFileTypeEnum.File, True) = False Then
                         GetExceptionalReport = Nothing
                         Exit Function
                     End If

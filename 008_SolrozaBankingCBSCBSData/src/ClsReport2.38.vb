@@ -90,9 +90,9 @@ Partial Public Class ClsReport2
             ' fails to load, the function returns Nothing.
             If mRepId = 4 Then 'Clearing Audit
                 If mblnSummary = True Then
-                    If objRpt.GetReport(284, EnumClass.RptFileTypeEnum.rptExcel, True) = False Then Exit Function
+                    If objRpt.GetReport(284, EnumClass.RptFileTypeEnum.Excel, True) = False Then Exit Function
                 Else
-                    If objRpt.GetReport(165, EnumClass.RptFileTypeEnum.rptExcel, True) = False Then Exit Function
+                    If objRpt.GetReport(165, EnumClass.RptFileTypeEnum.Excel, True) = False Then Exit Function
                 End If
 
                 mAccNature = 0
@@ -322,9 +322,9 @@ Partial Public Class ClsReport2
             End If
             If mRepId = 1 Or mRepId = 2 Or mRepId = 3 Or mRepId = 5 Then
                 If mblnSummary = True Then
-                    If objRpt.GetReport(284, EnumClass.RptFileTypeEnum.rptExcel, True) = False Then Exit Function
+                    If objRpt.GetReport(284, EnumClass.RptFileTypeEnum.Excel, True) = False Then Exit Function
                 Else
-                    If objRpt.GetReport(165, EnumClass.RptFileTypeEnum.rptExcel, True) = False Then Exit Function
+                    If objRpt.GetReport(165, EnumClass.RptFileTypeEnum.Excel, True) = False Then Exit Function
                 End If
 
                 mAccNature = 0

@@ -14,7 +14,7 @@ Partial Public Class ClsReport2
         Try
             ' Set first so every early exit returns Nothing.
             getbankchequequery = Nothing
-            If objReport.GetReport(43, EnumClass.RptFileTypeEnum.RptFile, True) Then
+            If objReport.GetReport(43, EnumClass.RptFileTypeEnum.File, True) Then
 
                 mstrqrystring = "select a.auto,a.trndate,a.branchcode,a.acno,a.instrumentnumber,a.favouring,a.amount,a.commission, " & _
                                 " a.paymentdate,a.status,a.duplicateinstno,a.duplicatedate,u1.alphacode as opr,u2.alphacode as spr  " & _
@@ -111,7 +111,7 @@ Partial Public Class ClsReport2
         Try
 
             GetBorrowerDir = Nothing
-            If objReport.GetReport(123, EnumClass.RptFileTypeEnum.RptFile, True) Then
+            If objReport.GetReport(123, EnumClass.RptFileTypeEnum.File, True) Then
                 mSqlStr = " select b.acno, b.name, b.openingbalance, " & _
                           " c.alphacode,c.code,d.amount, " & _
                           " d.DrawingPower,c.CurrencyCode from  borrowermaster br, accounts b,accounttype c,limitaccount d " & _

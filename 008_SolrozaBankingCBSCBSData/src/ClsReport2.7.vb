@@ -74,7 +74,7 @@ Partial Public Class ClsReport2
                 End If
                 ' Loads report template 272. Its first table, section 1 and the named text objects
                 ' are filled below.
-                If psetupmst.GetReport(272, RptFileTypeEnum.RPTfile, True) = True Then
+                If psetupmst.GetReport(272, RptFileTypeEnum.File, True) = True Then
                     ' The select and join text is built only for option 1 (drafts).
                     If mopttype = 1 Then
                         SelClause = " select " & GetIsNullForSQL() & "(f.Commission,0) as Commission , a.auto,A.VoucherNumber,f.instrumentalpha as instrumentalpha,f.instrumentnumber as instrumentnumber, " & _

@@ -33,7 +33,7 @@ Partial Public Class ClsReport2
 
             ' If the report template does not load, Nothing is returned and blnData keeps its
             ' incoming value.
-            If (mcallReport.GetReport(13741, EnumClass.RptFileTypeEnum.rptCrystalReport, True)) = True Then
+            If (mcallReport.GetReport(13741, EnumClass.RptFileTypeEnum.CrystalReport, True)) = True Then
                 StrSQL.Append("select c.code,a.acno,c.name,Presidents.Code as Presidentcode,Presidents.Name as PresidentName,Presidents.FatherName as PresidentFatherName,")
                 StrSQL.Append(" VisePresidents.Code as VisePresidentcode,VisePresidents.Name as VisePresidentName,VisePresidents.FatherName as VisePresidentFatherName,")
                 StrSQL.Append(" c.RegistrationNo,c.RegistrationDate,at.AlphaCode as AcTypeAlpha,at.BaseType,la.amount as limitamount,a.CurrencyCode,la.sanctiondate,la.Renewaldate as Renewaldate,la.effectivedate,la.DrawingPower,")

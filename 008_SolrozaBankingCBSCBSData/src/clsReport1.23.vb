@@ -28,7 +28,7 @@ Partial Public Class ClsReport1
         Dim lStrAndSecDate As String = ""
         Try
             getStandingInstruction = Nothing
-            If lObjCall.GetReport(105, RptFileTypeEnum.Crystal_Report, True) = True Then
+            If lObjCall.GetReport(105, RptFileTypeEnum.CrystalReport, True) = True Then
                 ' The second-date suffixes stay empty unless requested and the report type is not
                 ' 2, so the titles then show only the plain dd/MMM/yyyy dates.
                 If mShowSecondDate = True And lObjCall.mByteReportType <> 2 Then
@@ -232,7 +232,7 @@ Partial Public Class ClsReport1
             End If
             ' The query runs before the template loads. A template failure therefore comes after
             ' the database round trip and returns Nothing.
-            If lObjCalls.GetReport(106, RptFileTypeEnum.Crystal_Report, True) = False Then
+            If lObjCalls.GetReport(106, RptFileTypeEnum.CrystalReport, True) = False Then
                 Exit Function
             End If
             With lObjCalls.m_Report
@@ -425,7 +425,7 @@ Partial Public Class ClsReport1
             If blnFDODActivation = True Then
                 ' blnDateWise picks between the two report ids only for FD/OD. Other callers
                 ' always get template 109.
-                If lObjCalls.GetReport(IIf(blnDateWise = True, ReportId.ENT_WEALTH_OF_SYVIRIO_DATEWISELIST, ReportId.ENT_WEALTH_OF_SYVIRIO), RptFileTypeEnum.Crystal_Report, True) = False Then
+                If lObjCalls.GetReport(IIf(blnDateWise = True, ReportId.ENT_WEALTH_OF_SYVIRIO_DATEWISELIST, ReportId.ENT_WEALTH_OF_SYVIRIO), RptFileTypeEnum.CrystalReport, True) = False Then
                     getDueDiary = Nothing
                     Exit Function
                 End If
@@ -460,7 +460,7 @@ Partial Public Class ClsReport1
                     End Try
                 End With
             Else
-                If lObjCalls.GetReport(109, RptFileTypeEnum.Crystal_Report, True) = True Then
+                If lObjCalls.GetReport(109, RptFileTypeEnum.CrystalReport, True) = True Then
                     With lObjCalls.m_Report
                         .Database.Tables(0).SetDataSource(ltable)
                         Try

@@ -302,7 +302,7 @@ Partial Public Class ClsReport1
             Next
             ' If report template 115 cannot be loaded, blndata is False and Nothing is returned.
             ' blndata is True only when a report comes back.
-            If objCallRpt.GetReport(115, RptFileTypeEnum.CRYSTAL_Report) Then
+            If objCallRpt.GetReport(115, RptFileTypeEnum.CrystalReport) Then
                 objCallRpt.m_Report.Database.Tables(0).SetDataSource(dtGrid)
                 blndata = True
             Else

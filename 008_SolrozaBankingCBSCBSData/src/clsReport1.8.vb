@@ -71,7 +71,7 @@ Partial Public Class ClsReport1
             ' first.
             DropTableExist(strTmpTableName, True)
 
-            If clsr.GetReport(9080, EnumClass.RptFileTypeEnum.RptFileCrystal, True) = True Then
+            If clsr.GetReport(9080, EnumClass.RptFileTypeEnum.FileCrystal, True) = True Then
                 ' Bank nature 11 and "SSBL" exclude only base type 6 rather than 3, 4 and 6, and
                 ' also match signatures stored per account. Appending "" turns a missing setting
                 ' into an empty string, so ToUpper does not fail.

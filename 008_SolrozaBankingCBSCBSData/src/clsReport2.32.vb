@@ -54,7 +54,7 @@ Partial Public Class ClsReport2
                 strBankNature = ")"
             End If
             If mintExceptionRep = 1 Then
-                If obj.GetReport(21, RptFileTypeEnum.RptFile, True) = True Then
+                If obj.GetReport(21, RptFileTypeEnum.File, True) = True Then
                     If mBranchCode <> HOBRANCHCODE Then
                         branch_code = " and a.branchcode = " & mBranchCode
                     End If
@@ -146,7 +146,7 @@ Partial Public Class ClsReport2
                 If mBranchCode <> HOBRANCHCODE Then
                     branch_code = " and a.branchcode = " & mBranchCode
                 End If
-                If obj.GetReport(47, RptFileTypeEnum.RptFile, True) = True Then
+                If obj.GetReport(47, RptFileTypeEnum.File, True) = True Then
                     If mvrstDepostiDate <> mWorkingDate Then
                         ' The historical query hard-codes ISNULL and reads a "#" table, both SQL
                         ' Server syntax. The net figures work like this: deposit 10000 less part
@@ -211,7 +211,7 @@ Partial Public Class ClsReport2
             ElseIf mintExceptionRep = 3 Then
                 Dim mMonthlyview As String
 
-                If obj.GetReport(48, RptFileTypeEnum.RptFile, True) = True Then
+                If obj.GetReport(48, RptFileTypeEnum.File, True) = True Then
 
                     ' If the range starts on the working date, same-day transactions are read.
                     ' Otherwise the monthly table is used, and the same-day rows are added by the
@@ -297,7 +297,7 @@ Partial Public Class ClsReport2
                     GoTo SUBEXIT
                 End If
             ElseIf mintExceptionRep = 4 Then
-                If obj.GetReport(212, RptFileTypeEnum.RptFile, True) = True Then
+                If obj.GetReport(212, RptFileTypeEnum.File, True) = True Then
                     If mBranchCode <> HOBRANCHCODE Then
                         branch_code = " and a.branchcode = " & mBranchCode
                     End If
@@ -352,7 +352,7 @@ Partial Public Class ClsReport2
                     Exit Function
                 End If
             ElseIf mintExceptionRep = 5 Then
-                If obj.GetReport(54, RptFileTypeEnum.RptFile, True) = True Then
+                If obj.GetReport(54, RptFileTypeEnum.File, True) = True Then
 
                     If mBranchCode <> HOBRANCHCODE Then
                         branch_code = " and a.branchcode = " & mBranchCode
@@ -425,7 +425,7 @@ Partial Public Class ClsReport2
 
                 End If
             ElseIf mintExceptionRep = 6 Then
-                If obj.GetReport(144, RptFileTypeEnum.RptFile, True) = True Then
+                If obj.GetReport(144, RptFileTypeEnum.File, True) = True Then
 
 
                     If mBranchCode <> HOBRANCHCODE Then
@@ -473,7 +473,7 @@ Partial Public Class ClsReport2
 
                 End If
             ElseIf mintExceptionRep = 7 Then
-                If obj.GetReport(145, RptFileTypeEnum.RptFile, True) = True Then
+                If obj.GetReport(145, RptFileTypeEnum.File, True) = True Then
 
 
                     If mBranchCode <> HOBRANCHCODE Then
@@ -590,7 +590,7 @@ Partial Public Class ClsReport2
 
                 End If
             ElseIf mintExceptionRep = 8 Then
-                If obj.GetReport(23, RptFileTypeEnum.RptFile, True) = True Then
+                If obj.GetReport(23, RptFileTypeEnum.File, True) = True Then
 
 
                     If mBranchCode <> HOBRANCHCODE Then
@@ -651,7 +651,7 @@ Partial Public Class ClsReport2
                     End Try
                 End If
             ElseIf mintExceptionRep = 9 Then
-                If obj.GetReport(63, RptFileTypeEnum.RptFile, True) = True Then
+                If obj.GetReport(63, RptFileTypeEnum.File, True) = True Then
 
                     If mBranchCode <> HOBRANCHCODE Then
                         branch_code = " and d.branchcode = " & mBranchCode
@@ -704,7 +704,7 @@ Partial Public Class ClsReport2
                 End If
 
             ElseIf mintExceptionRep = 10 Or mintExceptionRep = 11 Then
-                If obj.GetReport(39, RptFileTypeEnum.RptFile, True) = True Then
+                If obj.GetReport(39, RptFileTypeEnum.File, True) = True Then
 
 
                     ' bankCondition doubles here as a branch filter with no table alias. It is
@@ -830,7 +830,7 @@ Partial Public Class ClsReport2
                 GetScrollReport = getAgentFDSummaryReport(mdblStAcNo, mdblEndAcNo, mvrstDepostiDate, mvrEndDepositDate, mvrStMatureDate, mvrEndMatureDate, mBranchCode, mWorkingDate, userid, terminalid, mCurrencyCode)
                 Exit Function
             ElseIf mintExceptionRep = 13 Then
-                If obj.GetReport(40, RptFileTypeEnum.RptFile, True) = True Then
+                If obj.GetReport(40, RptFileTypeEnum.File, True) = True Then
 
                     ' count(depositamount) counts only rows with a non-null amount. Rows are
                     ' grouped per scheme, alpha code, currency and scheme name.
@@ -873,7 +873,7 @@ Partial Public Class ClsReport2
             ElseIf mintExceptionRep = 17 Then
                 ' Only auto renewals posted on the working date itself are listed. The deposit
                 ' date range is not used in this mode.
-                If obj.GetReport(10149, RptFileTypeEnum.RptFile, True) = True Then
+                If obj.GetReport(10149, RptFileTypeEnum.File, True) = True Then
                     bankCondition = " select distinct nd.acno as nacno,b.alphacode as nactype," _
                                     & "c.status, " _
                                     & "c.name,nd.periodmonth,  nd.perioddays,nd.depositamount as newdepositamount," _

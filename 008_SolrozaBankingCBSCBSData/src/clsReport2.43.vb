@@ -35,7 +35,7 @@ Partial Public Class ClsReport2
             strStmt += ", Amount Number between " & dblStAmt & " and " & dblEnAmt
             strRepTitle = "Bond interest Report for date : " & dtpStDate.ToString("dd/MMM/yyyy", New System.Globalization.CultureInfo("en-US")) & " to " & dtpEnDate.ToString("dd/MMM/yyyy", New System.Globalization.CultureInfo("en-US")) & strStmt
             strRepTitle += ", As On " & pWDt.ToString("dd/MMM/yyyy", New System.Globalization.CultureInfo("en-US"))
-            If objRepDef.GetReport(10063, RptFileTypeEnum.RptFile, True) = True Then
+            If objRepDef.GetReport(10063, RptFileTypeEnum.File, True) = True Then
 
                 ' Currency codes are compared through UPPER on both sides, so codes stored in
                 ' different case still join.
@@ -112,7 +112,7 @@ Err:
 
             strRepTitle = "Govt. Bond Commission Report for date : " & dtpStDate.ToString("dd/MMM/yyyy", New System.Globalization.CultureInfo("en-US")) & " to " & dtpEnDate.ToString("dd/MMM/yyyy", New System.Globalization.CultureInfo("en-US")) & strStmt
             strRepTitle += ", As On " & pWDt.ToString("dd/MMM/yyyy", New System.Globalization.CultureInfo("en-US"))
-            If objRepDef.GetReport(10064, RptFileTypeEnum.RptFile, True) = True Then
+            If objRepDef.GetReport(10064, RptFileTypeEnum.File, True) = True Then
 
                 strsql = "select m.auto, a.acno, a.name as acname, m.BranchCode, B.Name as BranchName, a.actype, at.alphacode, at.currencycode, m.trndate, m.Amount CommAmt, I.TrnAmount TransAmt from " & strTbl & " m, accounts a, branchmaster b, accounttype at, TrnIncomeLekage I where a.acno = m.acno and a.actype=at.code and UPPER(a.currencycode)=UPPER(at.currencycode) and m.branchcode=b.code and m.Auto = I.DailyAuto And I.CommChargesNo = " & 9018
 
@@ -177,7 +177,7 @@ Err:
         Dim tblPara As New DataTable
         Dim objRepDef As New clsCallReport
         Try
-            If objRepDef.GetReport(9083, RptFileTypeEnum.RptFile, True) = True Then
+            If objRepDef.GetReport(9083, RptFileTypeEnum.File, True) = True Then
 
 
                 ' Rows with crdr below 4 add to RecAmt and rows above 3 add to PayAmt. The
@@ -244,7 +244,7 @@ Err:
         Dim tblTemp As New DataTable
         Dim objRepDef As New clsCallReport
         Try
-            If objRepDef.GetReport(9084, RptFileTypeEnum.RptFile, True) = True Then
+            If objRepDef.GetReport(9084, RptFileTypeEnum.File, True) = True Then
 
                 ' ResiduslBasix is Basic + DA - CommutedAmount, and NetPaid adds
                 ' MedicalAllownce to it. For example, 10000 + 2000 - 3000 = 9000, then + 500
@@ -288,7 +288,7 @@ Err:
         Dim tblTemp, tblPara As New DataTable
         Dim objRepDef As New clsCallReport
         Try
-            If objRepDef.GetReport(9085, RptFileTypeEnum.RptFile, True) = True Then
+            If objRepDef.GetReport(9085, RptFileTypeEnum.File, True) = True Then
 
                 ' NetPaid is summed per branch, with each field's nulls treated as 0 before
                 ' summing. pMonth is used only in the title.
@@ -341,7 +341,7 @@ Err:
         Dim tblTemp As New DataTable
         Dim objRepDef As New clsCallReport
         Try
-            If objRepDef.GetReport(9090, RptFileTypeEnum.RptFile, True) = True Then
+            If objRepDef.GetReport(9090, RptFileTypeEnum.File, True) = True Then
 
                 ' Commemorative items with status 9 are left out, and a null status counts as
                 ' 0. Both branch bounds are included, and rows come sorted by branch.

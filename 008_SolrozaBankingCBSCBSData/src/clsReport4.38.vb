@@ -50,7 +50,7 @@ Partial Public Class clsReport4
         Dim tblInsuranceDetail As DataTable = New DataTable
         Dim STR1 As String
         Try
-            If rptClass.GetReport(9177, EnumClass.RptFileTypeEnum.rptFileRPT, True) = True Then
+            If rptClass.GetReport(9177, EnumClass.RptFileTypeEnum.FILE_RPT, True) = True Then
 
                 Dim raHeader As String = ""
                 ' The terminal id suffix gives each terminal its own staging table. On SQL Server

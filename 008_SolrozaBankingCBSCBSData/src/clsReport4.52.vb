@@ -28,7 +28,7 @@ Partial Public Class clsReport4
 			tblename = GetTrnMonthTableName(FromDate, True)
       
 		
-			If Rep.GetReport(10293, RptFileTypeEnum.EReportFile, True) = True Then
+			If Rep.GetReport(10293, RptFileTypeEnum.ReportFile, True) = True Then
 	
 				sqlstmt = " select da.code as AgentCode,da.AgentName as Agentname,da.Accountcode, 1 as SummaryDetail,1 as ACTrn " & _
                         " ,a.trnDate,a.branchcode,a.acno   as acn,p.basetype, a.actype as atype " & _
@@ -95,7 +95,7 @@ Partial Public Class clsReport4
             ' listing.
             strCultureInfo = Thread.CurrentThread.CurrentUICulture
             LangCulture = strCultureInfo.TextInfo.CultureName
-            If Rep.GetReport(10150, RptFileTypeEnum.EReportFile, True) = False Then Exit Function
+            If Rep.GetReport(10150, RptFileTypeEnum.ReportFile, True) = False Then Exit Function
             ' SelType 0 lists every live limit account whose total limit is non-zero. Any other
             ' value adds the renewal and overdrawn tests and the security nature column.
             If SelType = 0 Then

@@ -236,7 +236,7 @@ Partial Public Class clsReport4
             DtSurety = OpenDataTable(dsSuretyName, DtSurety, "", True)
             ' Report 10163 must hold its main data in table 0 and a subreport named
             ' rptSuretyName.rpt, or these calls fail and the error goes to the outer handler.
-            If (RepObj.GetReport(10163, EnumClass.RptFileTypeEnum.rptrpt, True)) = True Then
+            If (RepObj.GetReport(10163, EnumClass.RptFileTypeEnum.Rpt, True)) = True Then
                 RepObj.m_Report.Database.Tables(0).SetDataSource(DtReptDataset)
                 RepObj.m_Report.Subreports.Item("rptSuretyName.rpt").Database.Tables(0).SetDataSource(DtSurety)
 

@@ -171,7 +171,7 @@ Partial Public Class clsReport4
             Else
                 mRptID = 10239
             End If
-            If rptObj.GetReport(mRptID, Enums.EnumClass.RptFileTypeEnum.CRYSTAL_REPORT, True) = True Then
+            If rptObj.GetReport(mRptID, Enums.EnumClass.RptFileTypeEnum.CrystalReport, True) = True Then
                 Dim objClsFuncs As New clsFunctions
                 ' The amount in words comes from the first row only.
                 AmtInWord = objClsFuncs.AmountToWords(rstData.Rows(0)!Amount, 0, 0, clsFunctions.AmountToWordFormatTypeEnum.DispCurrCode, "", "", clsFunctions.CurrCodePosEnum.Before, True, "en")

@@ -52,7 +52,7 @@ Partial Public Class clsReport4
 
             ' If the report file cannot be loaded, no query runs and the caller gets Nothing
             ' with blnData False.
-            If objCall.GetReport(ReportsIC.LoanDisbursed, RptFileTypeEnum.RptReport, True) Then
+            If objCall.GetReport(ReportsIC.LoanDisbursed, RptFileTypeEnum.Report, True) Then
                 strSQL.Append(" select LA.ACno,LA.SanctionDate,LA.Amount,A.Name ,BR.Name BranchName, ")
                 ' Each ornament bag's values are read from securitydata by field number and
                 ' keyed on the bag's security number. Each subquery must yield at most one row
@@ -345,7 +345,7 @@ Partial Public Class clsReport4
         Dim strAcClass As String = ""
         Dim strLangId As String = ""
         Try
-            If objCall.GetReport(ReportsIC.GoldPurchase, RptFileTypeEnum.RptReport, True) Then
+            If objCall.GetReport(ReportsIC.GoldPurchase, RptFileTypeEnum.Report, True) Then
                 ' LienForAccount is the loan account, and the lien's own Acno is reported as
                 ' RdAcno together with its holder's name.
                 strSQL.Append(" select LienForAccount AcNo,A.Name ,LA.Amount,LA.SanctionDate,LoanMaturityDate, ")

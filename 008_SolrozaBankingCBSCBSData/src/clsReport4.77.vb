@@ -25,7 +25,7 @@ Partial Public Class clsReport4
 
         oracultr = System.Threading.Thread.CurrentThread.CurrentUICulture.TextInfo.CultureName
         Try
-            If clsReport.GetReport(13424, Enums.EnumClass.RptFileTypeEnum.rptFileRpt, True) Then
+            If clsReport.GetReport(13424, Enums.EnumClass.RptFileTypeEnum.FILE_RPT, True) Then
 
                 ' An account is listed only when it has both a gross-weight row (FieldNumber 6)
                 ' and a net-weight row (FieldNumber 7), because GW and NW are inner-joined through
@@ -125,7 +125,7 @@ Partial Public Class clsReport4
             Else
                 rptId = 13432
             End If
-            If clsReport.GetReport(rptId, Enums.EnumClass.RptFileTypeEnum.rptFileRpt, True) = False Then Return Nothing
+            If clsReport.GetReport(rptId, Enums.EnumClass.RptFileTypeEnum.FILE_RPT, True) = False Then Return Nothing
 
             ' A range that is exactly the working date reads only Dailytransactions. Any other
             ' range reads the month table for mFromDt, so only that month's table is queried.

@@ -29,11 +29,11 @@ Partial Public Class clsReport4
         Dim tableName As String
         Try
             If misForSummary = 0 Then
-                If objCall.GetReport(13587, RptFileTypeEnum.CrystalReportFileType, True) = False Then
+                If objCall.GetReport(13587, RptFileTypeEnum.CrystalReportFile, True) = False Then
                     Return Nothing
                 End If
             Else
-                If objCall.GetReport(13588, RptFileTypeEnum.CrystalReportFileType, True) = False Then
+                If objCall.GetReport(13588, RptFileTypeEnum.CrystalReportFile, True) = False Then
                     Return Nothing
                 End If
             End If
@@ -196,7 +196,7 @@ Partial Public Class clsReport4
                     strRepHead = "Abnormal Collection Register "
             End Select
 
-            If objCall.GetReport(ReportNo, RptFileTypeEnum.CrystalReportFileType, True) = False Then
+            If objCall.GetReport(ReportNo, RptFileTypeEnum.CrystalReportFile, True) = False Then
                 Return Nothing
             End If
 

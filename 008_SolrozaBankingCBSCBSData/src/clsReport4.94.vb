@@ -103,7 +103,7 @@ Partial Public Class clsReport4
         Try
             ' When the report definition cannot be loaded, dt stays empty, so the method sets
             ' blndata to False and returns Nothing.
-            If clsBal.GetReport(13632, CBSEnums.EnumClass.RptFileTypeEnum.PDFFile, True) Then
+            If clsBal.GetReport(13632, CBSEnums.EnumClass.RptFileTypeEnum.Pdf_File, True) Then
                 If DBType = CBSEnums.EnumClass.DataBaseTypeEnum.ORACLE Then
 
                     ' The table name comes from the clock, and any existing table of that name is

@@ -143,7 +143,7 @@ Partial Public Class clsReport5
 
             End If
 
-            If objCallReport.GetReport(9034, RptFileTypeEnum.Crystal_Report, True) Then
+            If objCallReport.GetReport(9034, RptFileTypeEnum.CrystalReport, True) Then
                 With objCallReport.m_Report
                     .Database.Tables(0).SetDataSource(DBReturnTable)
                     ' Headings are set inside their own Try, so a text object missing from the
@@ -250,7 +250,7 @@ Partial Public Class clsReport5
                     Return Nothing
                 End If
 
-                If objCallReport.GetReport(POINTERREP, RptFileTypeEnum.Crystal_Report, True) Then
+                If objCallReport.GetReport(POINTERREP, RptFileTypeEnum.CrystalReport, True) Then
                     With objCallReport.m_Report
                         .Database.Tables(0).SetDataSource(DBReturnTable)
                         Try
@@ -313,7 +313,7 @@ Partial Public Class clsReport5
                     Return Nothing
                 End If
 
-                If objCallReport.GetReport(POINTERREPSUM, RptFileTypeEnum.Crystal_Report, True) Then
+                If objCallReport.GetReport(POINTERREPSUM, RptFileTypeEnum.CrystalReport, True) Then
                     With objCallReport.m_Report
                         .Database.Tables(0).SetDataSource(DBReturnTable)
                         Try

@@ -24,7 +24,7 @@ Partial Public Class clsReport5
             ' Reports 5 and 6 reuse report 1's file and query and differ only in the objects they
             ' hide and relabel. Report 5's captions say debit, report 6's say credit.
             If mReport = 1 Or mReport = 5 Or mReport = 6 Then
-                If vRptO.GetReport(ReportVchType.ECSByDate, RptFileTypeEnum.rptCrystalFile, True) = True Then
+                If vRptO.GetReport(ReportVchType.ECSByDate, RptFileTypeEnum.CrystalFile, True) = True Then
                     ' Each scalar subquery reads the row's own ECSTransAmount back through auto.
                     ' Code 66 feeds the Dr columns, 22 the Cr columns, and status 2 the Ret
                     ' columns. So only the one column matching the row's code and status is
@@ -278,7 +278,7 @@ Partial Public Class clsReport5
                 ' account. FAcType and TAcType are not applied in this query. The aliases
                 ' DrRetAmount and CrRetAmount differ from report 1's DrRetAmt and CrRetAmt; they
                 ' are the field names the ECSBranchWise report file receives.
-                If vRptO.GetReport(ReportVchType.ECSBranchWise, RptFileTypeEnum.rptCrystalFile, True) = True Then
+                If vRptO.GetReport(ReportVchType.ECSBranchWise, RptFileTypeEnum.CrystalFile, True) = True Then
                     mSQL = "Select b.Code as ECSBrCd, b.Name as ECSBrName, a.DestAcNo as acno, a.DestAcHolder as Name, a.ECSTransDate as ""Date"", a.ECSTransDate , a.DestSortCode as BankCode, a.UserNumber, a.UserName, a.UserDebit, " & _
                            GetIsNullForSQL() & "(c.ECSTransAmount,0) as DrAmt , " & GetIsNullForSQL() & "(d.ECSTransAmount,0) as CrAmt , " & GetIsNullForSQL() & "(e.ECSTransAmount,0) as DrRetAmount , " & GetIsNullForSQL() & "(f.ECSTransAmount,0) as CrRetAmount " & _
                            " , ac.actype, ACType.AccountName AS ACTypeName,ACType.Alphacode " & _
@@ -344,7 +344,7 @@ Partial Public Class clsReport5
             ElseIf mReport = 3 Then
                 ' Same query as report 2. The SQL only orders by date, so any grouping by month
                 ' comes from the ECSMonthlyNBranchwise report file.
-                If vRptO.GetReport(ReportVchType.ECSMonthlyNBranchwise, RptFileTypeEnum.rptCrystalFile, True) = True Then
+                If vRptO.GetReport(ReportVchType.ECSMonthlyNBranchwise, RptFileTypeEnum.CrystalFile, True) = True Then
                     mSQL = "Select b.Code as ECSBrCd, b.Name as ECSBrName, a.DestAcNo as acno, a.DestAcHolder as Name, a.ECSTransDate as ""Date"", a.ECSTransDate , a.DestSortCode as BankCode, a.UserNumber, a.UserName, a.UserDebit, " & _
                            GetIsNullForSQL() & "(c.ECSTransAmount,0) as DrAmt , " & GetIsNullForSQL() & "(d.ECSTransAmount,0) as CrAmt , " & GetIsNullForSQL() & "(e.ECSTransAmount,0) as DrRetAmount , " & GetIsNullForSQL() & "(f.ECSTransAmount,0) as CrRetAmount " & _
                            " , ac.actype, ACType.AccountName AS ACTypeName,ACType.Alphacode " & _
@@ -403,7 +403,7 @@ Partial Public Class clsReport5
                 End If
 
             ElseIf mReport = 4 Then
-                If vRptO.GetReport(ReportVchType.ECSRejectionSummary, RptFileTypeEnum.rptCrystalFile, True) = True Then
+                If vRptO.GetReport(ReportVchType.ECSRejectionSummary, RptFileTypeEnum.CrystalFile, True) = True Then
                     ' Report 4 keeps only rows with e.status = 2 and reports ReturnCharge, not the
                     ' transaction amount. DrAmt is the charge on a code 66 row and CrAmt the
                     ' charge on a code 22 row, each 0 when it does not apply. A status 2 row with

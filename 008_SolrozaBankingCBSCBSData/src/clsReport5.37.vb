@@ -291,7 +291,7 @@ Partial Public Class clsReport5
                     Exit Function
                 End If
 
-                If mcall.GetReport(10106, EnumClass.RptFileTypeEnum.RptFile, True) Then
+                If mcall.GetReport(10106, EnumClass.RptFileTypeEnum.File, True) Then
                     ' Header text failures are ignored so that a layout lacking one of these
                     ' objects still prints.
                     Try
@@ -376,7 +376,7 @@ Partial Public Class clsReport5
                     Exit Function
                 End If
 
-                If mcall.GetReport(10107, EnumClass.RptFileTypeEnum.RptFile, True) Then
+                If mcall.GetReport(10107, EnumClass.RptFileTypeEnum.File, True) Then
                     Try
 
                         ' The summary layout holds these objects directly on the report definition

@@ -158,7 +158,7 @@ Partial Public Class clsReport5
             ' Only the P&L with report option 3 uses template 10296 and the schedule grouping
             ' columns. Every other combination uses template 10115.
             If pGLPL = 2 AndAlso mReportOption = 3 Then
-                If objCallReport.GetReport(10296, EnumClass.RptFileTypeEnum.Crystal_Report_File, True) Then
+                If objCallReport.GetReport(10296, EnumClass.RptFileTypeEnum.CrystalReportFile, True) Then
                     ' On the working date, balances are read from the live GL tables. For any
                     ' other date they are rebuilt from the Balances history in the Else
                     ' branch.
@@ -331,7 +331,7 @@ Partial Public Class clsReport5
             Else
                 ' Template 10115 serves the balance sheet and every P&L option except 3. Its
                 ' temp table has no schedule columns.
-                If objCallReport.GetReport(10115, EnumClass.RptFileTypeEnum.Crystal_Report_File, True) Then
+                If objCallReport.GetReport(10115, EnumClass.RptFileTypeEnum.CrystalReportFile, True) Then
                     If CDate(pFDate) = mworkingdate Then
                         If pBrCode = HOBRANCHCODE Then
                             tmpSQL.Length = 0

@@ -521,7 +521,7 @@ Partial Public Class clsReport5
                 Else
                     ' If the layout fails to load, Nothing is returned and blnData keeps the value
                     ' the caller passed in.
-                    If rptSTD.GetReport(mReportID, EnumClass.RptFileTypeEnum.rptRPT, True) = False Then
+                    If rptSTD.GetReport(mReportID, EnumClass.RptFileTypeEnum.Rpt, True) = False Then
                         GetNPARegisterForMaha = Nothing
                         Exit Function
                     End If
@@ -653,7 +653,7 @@ Partial Public Class clsReport5
                         GetNPARegisterForMaha = Nothing
                         Exit Function
                     Else
-                        If rptSTD.GetReport(10341, EnumClass.RptFileTypeEnum.rptRPT, True) = False Then
+                        If rptSTD.GetReport(10341, EnumClass.RptFileTypeEnum.Rpt, True) = False Then
                             GetNPARegisterForMaha = Nothing
                             Exit Function
                         End If
@@ -727,7 +727,7 @@ Partial Public Class clsReport5
                         GetNPARegisterForMaha = Nothing
                         Exit Function
                     Else
-                        If rptSTD.GetReport(10107, EnumClass.RptFileTypeEnum.rptRPT, True) = False Then
+                        If rptSTD.GetReport(10107, EnumClass.RptFileTypeEnum.Rpt, True) = False Then
                             GetNPARegisterForMaha = Nothing
                             Exit Function
                         End If

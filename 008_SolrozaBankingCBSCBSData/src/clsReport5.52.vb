@@ -173,7 +173,7 @@ ByVal mFromTerm As Integer, ByVal mToTerm As Integer, ByVal mFromDate As Date, _
 
                 ' Template id for the type-level layout; the per-account branch loads a different
                 ' one.
-                If objReport.GetReport(10154, Enums.EnumClass.RptFileTypeEnum.rptFile, True) = True Then
+                If objReport.GetReport(10154, Enums.EnumClass.RptFileTypeEnum.File, True) = True Then
                     ' Failures while setting header text are swallowed, so a missing text object
                     ' still leaves the report usable.
                     Try
@@ -342,7 +342,7 @@ ByVal mFromTerm As Integer, ByVal mToTerm As Integer, ByVal mFromDate As Date, _
                     Return Nothing
                 End If
 
-                If objReport.GetReport(10249, Enums.EnumClass.RptFileTypeEnum.rptFile, True) = True Then
+                If objReport.GetReport(10249, Enums.EnumClass.RptFileTypeEnum.File, True) = True Then
                     Try
                         CType(objReport.m_Report.ReportDefinition.ReportObjects("txtbrname"), TextObject).Text = gStrRepHeader
                         CType(objReport.m_Report.ReportDefinition.ReportObjects("txtuserid"), TextObject).Text = "User ID : " & mUserId & "/" & mTerminalId

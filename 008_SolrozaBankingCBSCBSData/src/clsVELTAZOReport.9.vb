@@ -285,7 +285,7 @@ Partial Public Class clsVELTAZOReport
             ' Leaving here returns Nothing and does not touch blnData.
             If dt.Rows.Count <= 0 Then Exit Function
 
-            If CallReport.GetReport(11077, RptFileTypeEnum.rptFileRPT) Then
+            If CallReport.GetReport(11077, RptFileTypeEnum.FILE_RPT) Then
                 CallReport.m_Report.Database.Tables(0).SetDataSource(dt)
 
                 DirectCast(CallReport.m_Report.ReportDefinition.ReportObjects("txtBankName"), TextObject).Text = gStrRepHeader
@@ -447,7 +447,7 @@ Partial Public Class clsVELTAZOReport
                 ' dropped and Nothing is returned.
                 If dt.Rows.Count <= 0 Then Exit Try
 
-                If CallReport.GetReport(11084, RptFileTypeEnum.rptFileRPT) Then
+                If CallReport.GetReport(11084, RptFileTypeEnum.FILE_RPT) Then
                     CallReport.m_Report.Database.Tables(0).SetDataSource(dt)
 
                     DirectCast(CallReport.m_Report.ReportDefinition.ReportObjects("txtBankName"), TextObject).Text = gStrRepHeader

@@ -256,7 +256,7 @@ Public Class dBankReminders
 
             ' One running number is drawn per call, so every row for every id in this removal
             ' shares the same BatchId.
-            vBatchId = (New dRunningNumbers).NextNumber(RunningNumbersEnum.CHANGE_HISTORY)
+            vBatchId = (New dRunningNumbers).NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
             Dim autoNoArray As String() = Split(pAutoNoList, ",")
             ' An Int16 counter limits the loop to 32,768 ids; a longer list overflows.
             Dim i As Int16

@@ -100,7 +100,7 @@ Partial Public Class dClearingTransactions
                 If (rs.Rows(i).RowState = DataRowState.Added) Then
                     BCode = rs.Rows(i)("BranchCode")
                     Dt = rs.Rows(i)("TrnDate")
-                    dblVoucherNo = DRun.NextNumber(RunningNumbersEnum.TransNum)
+                    dblVoucherNo = DRun.NextNumber(RunningNumbersEnum.VoucherNo)
                     rs.Rows(i)("VoucherNumber") = dblVoucherNo
                     ' MS Access computes the next Auto with a query; other databases use the
                     ' stored-procedure path.

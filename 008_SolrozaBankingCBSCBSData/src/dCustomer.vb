@@ -311,7 +311,7 @@ Public Class dCustomer
 
             Do While blExistsCustID = True
                 Dim clsRunnings As New dRunningNumbers
-                ldNewNumber = clsRunnings.NextNumber(Enums.EnumClass.RunningNumbersEnum.Customer)
+                ldNewNumber = clsRunnings.NextNumber(Enums.EnumClass.RunningNumbersEnum.CustomerNo)
 
 
                 blExistsCustID = CustIDExists(ldNewNumber)

@@ -323,8 +323,8 @@ Partial Public Class dDailytransactions
             ' stay 0, and 0 is what goes into the rows and back to the caller.
             If Not blnValidateOnly Then
                 'Generate new scrollId from runnigNumbers
-                scrollID = oRunningNumbers.NextNumber(RunningNumbersEnum.ScrollIDs)
-                TDBatchNumber = oRunningNumbers.NextNumber(RunningNumbersEnum.TDBatchNumbers)
+                scrollID = oRunningNumbers.NextNumber(RunningNumbersEnum.ScrollID)
+                TDBatchNumber = oRunningNumbers.NextNumber(RunningNumbersEnum.TDBatchNumber)
             End If
             poutScrollID = scrollID
             poutTDBatchNo = TDBatchNumber

@@ -168,7 +168,7 @@ Partial Public Class dDailytransactions
             ' carries the same batch number.
             If pobjDB.dlyTDBatchNo = 0 Then
                 Dim objrunningNumbers As New dRunningNumbers
-                iTDBatchNo = objrunningNumbers.NextNumber(RunningNumbersEnum.SharedTransBatchNumbers)
+                iTDBatchNo = objrunningNumbers.NextNumber(RunningNumbersEnum.TDBatchNumber)
                 pobjDB.dlyTDBatchNo = iTDBatchNo
                 objrunningNumbers = Nothing
             End If

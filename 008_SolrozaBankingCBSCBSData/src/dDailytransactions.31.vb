@@ -81,7 +81,7 @@ Partial Public Class dDailytransactions
                     If pobjDB.dlyTDBatchNo = 0 Then
                         objRNum = New dRunningNumbers
 
-                        ArraIntCurrentTDBatchNumber = objRNum.NextNumber(RunningNumbersEnum.BatchNumberOffline)
+                        ArraIntCurrentTDBatchNumber = objRNum.NextNumber(RunningNumbersEnum.TDBatchNumber)
                         pobjDB.dlyTDBatchNo = ArraIntCurrentTDBatchNumber
 
                         objRNum = Nothing
@@ -429,7 +429,7 @@ SkipHoBranch:
             If (pobjDB.dlyTDBatchNo = 0) Then
                 objRNumber = New dRunningNumbers
 
-                ArraIntCurrentTDBatchNumber = objRNumber.NextNumber(RunningNumbersEnum.BatchNumberOffline)
+                ArraIntCurrentTDBatchNumber = objRNumber.NextNumber(RunningNumbersEnum.TDBatchNumber)
                 pobjDB.dlyTDBatchNo = ArraIntCurrentTDBatchNumber
 
                 objRNumber = Nothing

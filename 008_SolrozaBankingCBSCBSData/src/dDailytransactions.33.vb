@@ -222,7 +222,7 @@ skipHOAccounts:
             ' below shares it through pobjDB.
             If pobjDB.dlyTDBatchNo = 0 Then
                 Dim objRunnumbers As New dRunningNumbers
-                lngBatchNo = objRunnumbers.NextNumber(EnumClass.RunningNumbersEnum.Batchno_TDBatchNO)
+                lngBatchNo = objRunnumbers.NextNumber(EnumClass.RunningNumbersEnum.TDBatchNumber)
                 pobjDB.dlyTDBatchNo = lngBatchNo
                 objRunnumbers = Nothing
             End If

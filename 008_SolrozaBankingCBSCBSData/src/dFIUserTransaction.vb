@@ -141,7 +141,7 @@ Public Class dFIUserTransaction
 ' opened. All legs of this entry share that number.
 LBL_InsertTrans:
             objRunningNumbers = New dRunningNumbers
-            lintTDBatchNumber = objRunningNumbers.NextNumber(RunningNumbersEnum.DayTransaction)
+            lintTDBatchNumber = objRunningNumbers.NextNumber(RunningNumbersEnum.TDBatchNumber)
             pobjDB.dlyTDBatchNo = lintTDBatchNumber
             objRunningNumbers = Nothing
 
@@ -741,7 +741,7 @@ LBL_InsertTran:
             If pobjDB.dlyTDBatchNo = 0 Then
                 Dim objRunningNumbers As dRunningNumbers
                 objRunningNumbers = New dRunningNumbers
-                lintTDBatchNumber = objRunningNumbers.NextNumber(RunningNumbersEnum.DayTransaction)
+                lintTDBatchNumber = objRunningNumbers.NextNumber(RunningNumbersEnum.TDBatchNumber)
                 pobjDB.dlyTDBatchNo = lintTDBatchNumber
                 objRunningNumbers = Nothing
             End If

@@ -37,7 +37,7 @@ Public Class dGuaranteeIssue : Inherits DataCommon
                 ' A guarantee number is drawn only when the first row is new. Updated rows keep
                 ' the number they already have, and only Rows(0) is checked, so callers pass a
                 ' single-row table.
-                dt.Rows(0).Item("GuaranteeNo") = dRn.NextNumber(RunningNumbersEnum.Loan_Debit_GuaranteeNo)
+                dt.Rows(0).Item("GuaranteeNo") = dRn.NextNumber(RunningNumbersEnum.GuaranteeNo)
                 If getBankNature() = bankNature.CooperativeBank Then
                     yEndDate = ExecuteScalar("Select YearEndDate from BankParameters")
 

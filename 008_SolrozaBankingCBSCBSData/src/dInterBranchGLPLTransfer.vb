@@ -339,7 +339,7 @@ Public Class dInterBranchGLPLTransfer : Inherits DataCommon
             ' arrives carrying the debit leg's number.
             If pobjDB.dlyTDBatchNo = 0 Then
                 objRN = New dRunningNumbers
-                iholdBatchNo = objRN.NextNumber(RunningNumbersEnum.TDBatchNo)
+                iholdBatchNo = objRN.NextNumber(RunningNumbersEnum.TDBatchNumber)
                 pobjDB.dlyTDBatchNo = iholdBatchNo
                 objRN = Nothing
             End If

@@ -45,7 +45,7 @@ Public Class dKYCDetails
         Try
             ' Keeps drawing running numbers until one has no row in the customer table.
             While blnFlag = True
-                runNum = (New dRunningNumbers).NextNumber(EnumClass.RunningNumbersEnum.CustomerCode)
+                runNum = (New dRunningNumbers).NextNumber(EnumClass.RunningNumbersEnum.CustomerNo)
                 intCustID = runNum
                 blnFlag = CustIDExists(intCustID)
             End While

@@ -34,7 +34,7 @@ Public Class dNominees
             ' Added rows take consecutive Auto values, for example 42, 43 and 44 when the branch
             ' maximum is 41. Modified rows keep their Auto.
             Dim Auto As Integer = GetNextNomineeAuto(rs.Rows(0).Item("BranchCode"))
-            Dim RItemNO As Integer = objDRunningNumbers.NextNumber(RunningNumbersEnum.Nominees)
+            Dim RItemNO As Integer = objDRunningNumbers.NextNumber(RunningNumbersEnum.NomineeNo)
             For Each rw As DataRow In rs.Rows
                 If rw.RowState = DataRowState.Added Then
                     rw("Auto") = Auto

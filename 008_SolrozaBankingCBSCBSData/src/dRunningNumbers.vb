@@ -100,11 +100,11 @@ Public Class dRunningNumbers
 
             Return "DRCASHSCROLL"
 
-         Case EnumClass.RunningNumbersEnum.CorrectionNo
+         Case EnumClass.RunningNumbersEnum.ChangeHistoryBatchID
 
             Return "CORRECTIONBATCH"
 
-         Case EnumClass.RunningNumbersEnum.TDBatchNo
+         Case EnumClass.RunningNumbersEnum.TDBatchNumber
 
             Return "TDBATCHNUMBER"
 
@@ -112,7 +112,7 @@ Public Class dRunningNumbers
 
             Return "TDRATERECORD"
 
-         Case EnumClass.RunningNumbersEnum.UserNo
+         Case EnumClass.RunningNumbersEnum.UserCode
 
             Return "USERNUMBER"
 
@@ -128,7 +128,7 @@ Public Class dRunningNumbers
 
             Return "BUYERCODE"
 
-         Case EnumClass.RunningNumbersEnum.pTransportCode
+         Case EnumClass.RunningNumbersEnum.TransportMaster
 
             Return "TRANSPORTMASTER"
 

@@ -275,7 +275,7 @@ Public Class dStatementByEmail
             ' Auto of Rows(0), which is the retired row when one existed.
             If blnForChangePwd Then
                 Dim ord As New dRunningNumbers
-                lTrnId = ord.NextNumber(RunningNumbersEnum.ChangeHistoryAutoNumber)
+                lTrnId = ord.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
                 lHstRec.Append("insert into ChangeHistory (BranchCode, BatchId, TableCode, FieldCode, Oldvalue, OldDesc, newvalue, NewDesc, Acno, DepositNumber, Corrdate, Operator, Supervisor, Authorised, " & _
                                "FirstCode,  SecondCode, " & _
                                "Node) " & _
@@ -331,7 +331,7 @@ Public Class dStatementByEmail
                     Return False
                 Else
                     Dim ord As New dRunningNumbers
-                    lTrnId = ord.NextNumber(RunningNumbersEnum.ChangeHistoryAutoNumber)
+                    lTrnId = ord.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
                     For i As Integer = 0 To rs.Rows.Count - 1
                         ' Audit rows are written only when a second pending row exists. Old
                         ' values come from Rows(1) and new values from Rows(0). A first-ever
