@@ -126,21 +126,12 @@ Public Class EnumClass
         StatisticsCodes
         SuretyNames
         LimitsAndSecurity
-        PenalIntCalculation
         TDLinking
         BulkAccountOpening
-        GeneralScreen
-        Joint
-        Signatory
         Remarks
-        POW
-        Statistical
-        Limit
-        Surety
         Loan
         Disbursement
         RepaySchedule
-        TDLink
         Charges
         DrInterest
         CrInterest
@@ -149,7 +140,6 @@ Public Class EnumClass
         AgclgInt
         DepositMaster
         Modify
-        AddLimitAndSecurity
         CorrectionMenu
         LoanAccountModification
         AdminMails
@@ -194,49 +184,32 @@ Public Class EnumClass
     End Enum
 
     Public Enum AccountStatusEnum
-        Closed
-        InOperative
-        eClosed
         Redeemed
-        Account_Closed
         Active
         Frozen
-        Dormant
         AccountClosed
         InOperativeAccount
         InCompleteApplication
         CHEQUE_BOOK_NOT_ISSUED_ALLOWED
-        Freeze
         RenewedAccount
         OpenAccount
         Written_off
-        asClose
         Suspense
         Dead
         Inactive
         ActiveDormant
         InactiveDormant
-        ClosedAccounts
         Cancelled
-        ClosedAccount
         Regular
-        InactiveAc
         dormantAccounts
         Operative
         Allocated
         DeadAccount_2
         NonOperative
         StopPayment
-        asClosed
-        AcClosed
         AcReserved
-        AcDormant
-        Close
         Locked
-        ALBClosed
         AccountStatusNotAvailable
-        AccountStatusInoperative
-        AccountStatusDormant
         AccountStatusMinorStd
         AccountStatusBookNotHanded
         AccountStatusOnlyNonCashTrn
@@ -250,9 +223,7 @@ Public Class EnumClass
         AccountStatusPassingIndRestrict
         AccountStatusPendingClearing
         AccountStatusOverDrawn
-        Suspende
         Normal
-        Freezed
         WithdrawalStopped
         OperationsStopped
         SuitFile
@@ -1215,14 +1186,9 @@ Public Class EnumClass
 
     Public Enum BCPOStatusEnum
         IS_PO
-        REVAL
         IS_LD
         RE_b_TT_L
-        DUPLICATE
-        RE_Inst_TT
-        REVAL_AUTH
         Paid
-        STOP_PAY
         Instruction_Not_Found
         Remitted
         Payment_Stopped
@@ -1233,14 +1199,11 @@ Public Class EnumClass
         DraftDamageOrLostReissueWithBc
         DraftDamageOrLostReissueWithoutBc
         Issuedinbalance
-        Revalued
         CopyIssued
         Ready
         BCPOCancelled
         BCPOValidated
         BCPODuplicateIssued
-        L
-        Payed
         Cancelled
         CancelValidated
         freeze
@@ -1351,7 +1314,6 @@ Public Class EnumClass
         SCWSCredit
         SCWSDebit
         Clearing
-        ClgMultipleCrColl
         MulipleCreditAcBookingClearing
         BookingClgcashnote
         bookingClgMetals
@@ -1371,10 +1333,6 @@ Public Class EnumClass
         S_Trn
         FDA_CLOSE_INT_TDS
         FDA_CLOSE_INT_TDS_Reversal
-        Regular
-        MULTIPLEBOOKING
-        MultipleCredit
-        Normal
         CollDeptCrParkingGL
         GLCredit
         GLDebit
@@ -1680,9 +1638,6 @@ Public Class EnumClass
         PostedToInProcess
         PostedToUnused
         IscFrTd
-        ChqCancelled
-        ChqUnIssued
-        ChqStopPayment
         NotAuthorised
         [ReadOnly]
         Paid
@@ -1694,12 +1649,9 @@ Public Class EnumClass
         Used
         NotFound
         IssuedforClearing
-        ChequePaid
         Available
         Cleared
-        gChqCancelled
         gChqIssued
-        gChqUsed
         Found
     End Enum
 
@@ -1882,14 +1834,12 @@ Public Class EnumClass
 
     Public Enum ChgCalFunction
         Flat
-        Periodic
         Slab_On_Balance
         Slab_On_Transactions
         TrnPartLiq
         ByFunction
         NotConfigured
         NoApplicability
-        Periodical
         AverageLive
         AnyDrOD
         AverageStat
@@ -1897,7 +1847,6 @@ Public Class EnumClass
         AlwaysWaive
         chrImpossible
         chrNoOfDebits
-        chrPeriodical
         chrFlatAndADP
         chrFlatAndF
         chrADPAndLeaveFlat
@@ -1912,22 +1861,10 @@ Public Class EnumClass
         TransactionCharge
         AccountTypeCharge
         BaseTypeCharge
-        GetChgOnAmtnBThatType
-        GetChgOnAmtType
-        GetChgForBaseType
-        GetChgOnFlat
         GetError
-        enuTrnChgForAmntNBaseType
-        enuTrnChgForAmtTypeOnly
-        enuTrnChgForBaseType
         enuSysChgOnlyFlatFormula
         enuSysChgOnlySTRuleFormula
         enuSysChgOnlyVarRules
-        ErrFun
-        FlatAndAmountBT
-        FalatAmt
-        FlatBaseTypeOnly
-        FlatChgType
         ChgIndModuleCalc
     End Enum
 
@@ -1959,13 +1896,9 @@ Public Class EnumClass
         ReleaseClearing
         Post_by_Dr
         Post_by_Cr
-        byEnquiry
-        Credit
         PostCreditWithNoClearng
         PostingCredit
         ClearingPasstoAuthroisation
-        ClearingTypePosting
-        ClearingTypeCredit
         OnlyPostcredit
         Posting_Cr
         UnPosting_Cr
@@ -2345,8 +2278,6 @@ Public Class EnumClass
         AGENDA6
         AGENDA7
         OptBLRights
-        OptPartyStmtTrx
-        OptStopPayment
         OptIntPayment
     End Enum
 
@@ -2423,16 +2354,12 @@ Public Class EnumClass
         IbcIbcLodgement
         IbcSupervisorAuthorisation
         IbcDeleteSupervisorAuthorisation
-        IBcChequeReceived
-        IBcChequeReceivedAuth
         IBcChequeRecDelAuth
         IBcChequeRealised
         IBcChequeReturned
         IBcChequeCanceled
         IBcChequeCancelledAuth
         IBcChqDelAuth
-        IBcChequeRemitted
-        IBcChequeRemittedAuth
         IBcReturn
         IBcReturnAuth
         IBcDeleteReturnAuth
@@ -2524,7 +2451,6 @@ Public Class EnumClass
         OBCChangeReal
         OBCSale
         OBSForciblyDue
-        Receive
         EnRecOBC
         EN_UN_RECEIVE
         EN_RE_AUTHORISE
@@ -2555,23 +2481,13 @@ Public Class EnumClass
         EnOBCOperationType_Transfer
         EnOBCOperationType_EditingOBC
         EnOBCOperationType_Purchase_Modify
-        EnOBCOperationType_Purchase
         EnOBCOperationType_Discount
-        EnOBCOperationType_Cancel
-        EnOBCOperationType_Purchase_Authorisation
-        EnOBCOperationType_Discount_Authorisation
-        EnOBCOperationType_Receipt
         EnOBCOperationType_ChangeDueDate_Revert
-        EnOBCOperationType_ChangeDueDate_Authorisation
-        EnOBCOperationType_Duedate_Change
         EnOBCOperationType_Finacing_Authorisation
         EnOBCOperationtype_sendToCollection
         EnOBCOperationtype_Finacing
-        EnOBCOperationType_Realisation
         UpdateChangeDueDate
         AuthorizeChangeDueDate
-        ChangeDueDate
-        Purchasing
         Entry
         AllList
         AuthorisePurchase
@@ -2624,11 +2540,8 @@ Public Class EnumClass
         Purchase
         enmSend
         enmReauthRealise
-        enmReceive
         enmReauthReceive
-        enmPurchase
         enmReauthPurchase
-        Receive
         EnRecOcc
         EN_UN_RECEIVE
         EN_RE_AUTHORISE
@@ -2638,7 +2551,6 @@ Public Class EnumClass
         Normal
         AddNew
         Authorisation
-        ReceiveAuthorisation
         DueDateChange
         BankGuarantee
         OCCAdd
@@ -3014,11 +2926,8 @@ Public Class EnumClass
     End Enum
 
     Public Enum GetRecordConditionEnum
-        Unauthorised
-        gRecEquals
         gRecLE
         GetRecord_ForUpdate
-        enmAll
         enmFromFirst
         None
         Active
@@ -3038,30 +2947,16 @@ Public Class EnumClass
         byExactValue
         byValue
         PrematureDeposit
-        All
-        NotAuthorised
         All_Records
         Only_Deleted_Records
         Except_Deleted_Records
         Only_Authorised
         Only_UnAuthorised
-        AuthorizedRecord
-        UnAuthorizedRecord
-        AllRecord
-        rtAuthorised
-        rtUNAuthorised
         rtAlteredAndUNAuthorised
         rtAuthoisedAndUNAuthorised
-        NonAuthorised
-        Authorised
         CheckAuthorised
         New_OR_NotAuthorised
-        Deleted
-        RecordAll
         RecordModified
-        RecordUnAuthorised
-        RecordDeleted
-        RecordAuthorised
     End Enum
 
     Public Enum GetRecordReasonEnum
@@ -3081,9 +2976,7 @@ Public Class EnumClass
         enmForAgentCom
         None
         ForViewing
-        ForView
         eViewScheme
-        eAuthorise
         BusinessReason
         ForUpdate
         VoucherTypeNotInBGCCharge
@@ -3294,10 +3187,7 @@ Public Class EnumClass
     Public Enum InterestRateTypeEnum
         DrawingPowerHistoric
         FDInterest
-        Debitinterest
         Against_Clearing
-        DEBIT
-        Credit
         PenalInterest
         LoanAgainstClg
         AccountOperative
@@ -3323,7 +3213,6 @@ Public Class EnumClass
         Com
         Daily
         PenalAmountRate
-        PenalIntRate
     End Enum
 
     Public Enum InterestTransEnum
@@ -3854,7 +3743,6 @@ Public Class EnumClass
     End Enum
 
     Public Enum myListOptions
-        bcoByCode
         AllRecords
         ListAll
         ListCodeAndDescription
@@ -3871,18 +3759,12 @@ Public Class EnumClass
         Show_Both_Name_And_Code
         Code_Branch_Name
         Code_Only
-        All_Fields
         omlCode
         omlDescription
-        lsltCodeOnly
         lsltCodeNarration
         byCode
         List_By_CustomerCode
-        eCodeOnly
-        eCodeandDescr
-        eAllFields
         welranixCodes
-        Code_Description
         Codes
         CodesAndNames
         Extended
@@ -3894,11 +3776,9 @@ Public Class EnumClass
         TypeCodeOnly
         TypeCodeName
         mIntegerList
-        lstCodeAndDesc
         LO_ForEditing
         LO_ForPrinting
         LO_ForCombo
-        listCodeOnly
         listCodeName
         ListINIDWise
         ListDescrWithINID
@@ -4157,16 +4037,12 @@ Public Class EnumClass
         DDByBranch
         POByBranch
         MTTByBranch
-        MT
         Fxr
         EditDrawalAC
         EditSwiftMTA
         EditNostroAC
         EditIBankAC
         RemittReason
-        DD
-        PO
-        TT
         MTTT_Pmt
         MTTT_Rec
         CurrentAcno
@@ -4198,8 +4074,6 @@ Public Class EnumClass
         StockPayOrder
         RemitName
         All
-        Demand_Draft
-        Pay_Order
         TT_Credit_Transfer
         Own_Cheque_Credit
         ArAccount
@@ -4271,10 +4145,8 @@ Public Class EnumClass
         IssueEntry
         DDPaidRevalue
         DuplicateCancellation
-        DupDD
         DuplicatePayment
         Annulment
-        Duplicate_Cancellation
         DD_LostReversal
         Discard
         IssueDD
@@ -4824,24 +4696,15 @@ Public Class EnumClass
         RecurringDeposit
         FixedDeposit
         PrematureWithdrawal
-        PreMature
         FDR
         Dailing
         TD
-        Recurring
-        eTermDeposit
-        eRecurringDeposit
         BeforeCompMture_Amt
         OnMaturity
-        RD
-        Frd
-        RecurDeposit
-        TermDeposit
         Deposit
         FDWithNonReinvestment
         Cumulative
         clsOnFlow
-        clsRecurring
         Flexi
         Regular
     End Enum
@@ -5537,8 +5400,6 @@ Public Class EnumClass
         OpenWithoutReceiptPrint
         Oldest
         Renewed
-        trnfdAll
-        None
         FDIntCalc
         FDPayment
         TDSTrn
@@ -5555,7 +5416,6 @@ Public Class EnumClass
         DpstDtChange
         Extension
         FDSimulatedReversal
-        NewDeposit
         RenewRenewalRqst
         DpstIRChangeRqst
         RenewalName
@@ -5565,8 +5425,6 @@ Public Class EnumClass
         TempOverdraft
         New_Deposit
         matured
-        heRenewal
-        heRepatriation
         All
         FDR
         Reissue
@@ -5694,7 +5552,6 @@ Public Class EnumClass
 
     Public Enum VoucherTypeEnum
         JournalVch
-        ContraVch
         DebitInterestApplied
         VOSHGDepositInt
         ContraVoucher
@@ -6957,14 +6814,6 @@ Public Class EnumClass
         Authorised
         correction
         closingAuthorisation
-    End Enum
-
-    Public Enum BCPOStatus
-        Remitted
-        Paid
-        Stop_Payment
-        Duplicate_Issued
-        Revalidated
     End Enum
 
     Public Enum EnumAuthorisationStatus

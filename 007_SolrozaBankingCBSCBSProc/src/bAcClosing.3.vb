@@ -1738,7 +1738,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                         ' is closed only when the account update succeeds.
                         If .GetRecord(pAcNo, Nothing, 0, 0, True, True) Then
                             CoustomerNo = .CustomerNumber
-                            .Status = AccountStatusEnum.Closed
+                            .Status = AccountStatusEnum.AccountClosed
                             .IsClosingAuthorised = 1
                             .ClosingSupervisor = pnSpr
                             vblnResult = .InsertUpdateRecord(DataUpdateEnum.Update)
@@ -1784,7 +1784,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                     AcstatusChangeHistoryrow = AcStatusChangeHistoryTable.NewRow
                     AcstatusChangeHistoryrow("AcNo") = pAcNo
                     AcstatusChangeHistoryrow("OldStatus") = dtAcclosing.Rows(0)("oldStatus")
-                    AcstatusChangeHistoryrow("NewStatus") = AccountStatusEnum.Closed
+                    AcstatusChangeHistoryrow("NewStatus") = AccountStatusEnum.AccountClosed
                     AcstatusChangeHistoryrow("EntryDate") = AccountClosingDate
                     AcstatusChangeHistoryrow("EntryTime") = Now
                     AcstatusChangeHistoryrow("EntryOpr") = ClosingOperator
@@ -1799,7 +1799,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                     AcStatusChangeHistoryTable.Dispose()
                     AcStatusChangeHistoryTable = Nothing
 
-                    dtAcclosing.Rows(0)("Status") = AccountStatusEnum.Closed
+                    dtAcclosing.Rows(0)("Status") = AccountStatusEnum.AccountClosed
                     dtAcclosing.Rows(0)("IsClosingAuthorised") = 1
                     dtAcclosing.Rows(0)("ClosingSupervisor") = pnSpr
 
@@ -1883,7 +1883,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                     End If
                 End With
                 dtAcclosing = oAcClosingData.GetRecord(pAcNo, "")
-                dtAcclosing.Rows(0)("Status") = AccountStatusEnum.Closed
+                dtAcclosing.Rows(0)("Status") = AccountStatusEnum.AccountClosed
                 ' 9 matches the rejection mark set on the account at 1676.
                 dtAcclosing.Rows(0)("IsClosingAuthorised") = 9
                 dtAcclosing.Rows(0)("ClosingSupervisor") = pnSpr

@@ -895,7 +895,7 @@ FillDetails_Error:
             Case ChgCalFunction.Flat
                 GetAcClosingCharges = bchargecalc.TrnChgForFlat(pAcNo, vintChgCode, vcSubService, 13, vdtCurrDate, vlngChargeAmount, 0, "", "")
 
-            Case ChgCalFunction.Periodic
+            Case ChgCalFunction.PeriodicalCharge
 
             Case ChgCalFunction.Slab_On_Balance
 

@@ -467,7 +467,7 @@ Public Class bAccountCardPrintDtl
                         ' An in-operative status only sets the message; it does not make the
                         ' balance short. If the balance is also short, the message below replaces
                         ' this one.
-                        If objAccount.Status = AccountStatusEnum.InOperative Then
+                        If objAccount.Status = AccountStatusEnum.InOperativeAccount Then
                             sOutAcMsg = String.Concat(GetBusinessMessage(BusinessResource.CommonResource, "Msg0261"), "|")       'Account is In-Operative
                         End If
                         '  if ActualBalance is in -ve

@@ -500,7 +500,7 @@ Err_Handler:
             If pAcno > 0 And pCustNo = 0 Then
                 If GetOnlyAccountsRecord(pAcno) = True Then
                     lCustNo = mvarCustomerNumber
-                    If mvarStatus = AccountStatusEnum.eClosed Then
+                    If mvarStatus = AccountStatusEnum.AccountClosed Then
                         pOutError = GetBusinessMessage(BusinessResource.AccountResource, "Msg0093")
                         Return Nothing
                     ElseIf mvarAuthorised <> 0 Then

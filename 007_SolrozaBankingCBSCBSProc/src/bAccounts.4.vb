@@ -755,7 +755,7 @@ NotEligibleForAOS:
             'incase of of fd acccount or if account is not new (edit) and the oter account for which
             'warning is being taken is being said as a joint account holder
 
-            If (intCrDrType = EnumClass.InterestRateTypeEnum.FDInterest Or intCrDrType = EnumClass.InterestRateTypeEnum.Debitinterest) AndAlso OtherAcRateString <> "" Then
+            If (intCrDrType = EnumClass.InterestRateTypeEnum.FDInterest Or intCrDrType = EnumClass.InterestRateTypeEnum.DebitInterestRate) AndAlso OtherAcRateString <> "" Then
                 'check for the existence of other account
 
                 otherAcRates = Split(OtherAcRateString, "|")

@@ -26,7 +26,7 @@ Partial Public Class bAccounts
     Public Function SavePenalIntCalcuation(ByVal iMode As EnumClass.AcAddEditEnum) As Boolean
         Dim blnUpdationOK As Boolean
         Try
-            intProcessToSave = Enums.EnumClass.AccountOpeningProcessEnum.PenalIntCalculation
+            intProcessToSave = Enums.EnumClass.AccountOpeningProcessEnum.PenalInterestCalculation
             AddEdit = Enums.EnumClass.AcAddEditEnum.Modify
             ' ProcessOver = 0 means the account-opening steps are still in progress. Once they are
             ' over, the save is treated as a modification stamped with the last correction
@@ -40,7 +40,7 @@ Partial Public Class bAccounts
                 AccountMaster.lngUserID = LastCorrectionOpr
             End If
             ' The account master is told which opening step changed it before it is saved.
-            AccountMaster.ProcessModified = Enums.EnumClass.AccountOpeningProcessEnum.PenalIntCalculation
+            AccountMaster.ProcessModified = Enums.EnumClass.AccountOpeningProcessEnum.PenalInterestCalculation
             blnUpdationOK = AccountMaster.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
             blnUpdationOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
 

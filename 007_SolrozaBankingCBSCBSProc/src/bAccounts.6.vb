@@ -247,11 +247,11 @@ Partial Public Class bAccounts
                 ' each rate type.
                 If (mvarBaseType = BaseTypeEnum.LoanAccounts Or mvarBaseType = 4 Or mvarBaseType = 3) Then
                     Dim objDefIntRate As New bIntRateMasterDefault
-                    If InterestRates.GetRecord(Me.AcNo, InterestRateTypeEnum.Debit, CurrDate) = True Then
+                    If InterestRates.GetRecord(Me.AcNo, InterestRateTypeEnum.DebitInterestRate, CurrDate) = True Then
                         If AccountTypeBranch.DebitInterestRate <> 0 And Not AccountTypeBranch.DebitInterestRate = InterestRates.Rate1 Then
                             With objDefIntRate
                                 .Acno = Me.AcNo
-                                .RateType = InterestRateTypeEnum.Debit
+                                .RateType = InterestRateTypeEnum.DebitInterestRate
                                 .DefRate = AccountTypeBranch.DebitInterestRate
                                 .NewRate = InterestRates.Rate1
                                 .InsertUpdateRecord(DataUpdateEnum.Insert)
@@ -259,11 +259,11 @@ Partial Public Class bAccounts
                         End If
                     End If
 
-                    If InterestRates.GetRecord(Me.AcNo, InterestRateTypeEnum.Credit, CurrDate) = True Then
+                    If InterestRates.GetRecord(Me.AcNo, InterestRateTypeEnum.CreditInterestRate, CurrDate) = True Then
                         If AccountTypeBranch.PenalInterestRate <> 0 And Not AccountTypeBranch.PenalInterestRate = InterestRates.Rate1 Then
                             With objDefIntRate
                                 .Acno = Me.AcNo
-                                .RateType = InterestRateTypeEnum.Credit
+                                .RateType = InterestRateTypeEnum.CreditInterestRate
                                 .DefRate = AccountTypeBranch.PenalInterestRate
                                 .NewRate = InterestRates.Rate1
                                 .InsertUpdateRecord(DataUpdateEnum.Insert)
@@ -317,7 +317,7 @@ Partial Public Class bAccounts
                     dtOpeningDate = CurrDate
                 End If
                 If CDate(LoanDetails.FirstInstDate) > CurrDate Then
-                    If InterestRates.GetRecord(Me.AcNo, InterestRateTypeEnum.Debit, dtOpeningDate) Then
+                    If InterestRates.GetRecord(Me.AcNo, InterestRateTypeEnum.DebitInterestRate, dtOpeningDate) Then
                         If CDate(InterestRates.StartingDate) <> CDate(LoanDetails.FirstInstDate) Then
                             If blnAuthoHistory = True Then
                                 ' The correction batch ID is reused when one was supplied.
@@ -339,7 +339,7 @@ Partial Public Class bAccounts
                         ' The debit rate is read again by opening date. If it already matches the
                         ' moratorium slab (same start, end and rate), nothing is written. If it
                         ' differs, it is updated. If it is missing, a new slab is inserted.
-                        If InterestRates.GetRecord(Me.AcNo, InterestRateTypeEnum.Debit, dtOpeningDate) Then
+                        If InterestRates.GetRecord(Me.AcNo, InterestRateTypeEnum.DebitInterestRate, dtOpeningDate) Then
                             If InterestRates.StartingDate = dtOpeningDate AndAlso CDate(InterestRates.EndingDate) = CDate(LoanDetails.FirstInstDate).AddDays(-1) AndAlso InterestRates.Rate1 = AccountMaster.MoratoriumDrIntRate Then
                             Else
                                 If blnAuthoHistory = True Then

@@ -52,7 +52,7 @@ Partial Public Class bAccounts
                     flgMultiCurrencyReject = 1
 
                     rsMain.Rows(0)("Authorised") = 0
-                    rsMain.Rows(0)("Status") = AccountStatusEnum.Account_Closed
+                    rsMain.Rows(0)("Status") = AccountStatusEnum.AccountClosed
                     rsMain.Rows(0)("Closingdate") = FetchWorkingDate(Me.BranchCode)
 
                     If mvarBaseType = BaseTypes.BankGuarantee Then

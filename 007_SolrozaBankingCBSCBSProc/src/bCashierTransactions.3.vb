@@ -40,7 +40,7 @@ Partial Public Class bCashierTransactions
 				' against it.
 				mvarOldOptionId = mvarOptionID
 				GetRecord = True
-				If mvarStatus = AccountStatusEnum.Dormant Or mvarStatus = AccountStatusEnum.Deleted Then
+				If mvarStatus = AccountStatusEnum.dormantAccounts Or mvarStatus = AccountStatusEnum.Deleted Then
 					mvarblnValidForTrn = False
 				End If
 				' An unauthorised record, like a dormant or deleted one, is loaded but flagged as

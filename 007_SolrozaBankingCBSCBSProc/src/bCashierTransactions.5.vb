@@ -58,7 +58,7 @@ Partial Public Class bCashierTransactions
                             .MErrorStr &= GetBusinessMessage(BusinessResource.CommonResource, "Msg0004") & "|"
                             'Account has been Frozen
                             bResult = False
-                        Case AccountStatusEnum.Dormant
+                        Case AccountStatusEnum.dormantAccounts
                             .MErrorStr &= GetBusinessMessage(BusinessResource.CommonResource, "Msg0147") & "|"
                             'Account has been made Dormant
                             bResult = False
@@ -183,17 +183,17 @@ Partial Public Class bCashierTransactions
                     ' cheque book.
                     Select Case MyChequeBook.Status(MyChequeBook.ChequeNumber)
                         'Status Messages to be checked and Displayed
-                        Case ChequeBookStatusEnum.ChqCancelled
+                        Case ChequeBookStatusEnum.Cancelled
                             'Cheque Has Been Already Cancelled
                             ErrorStr &= GetBusinessMessage(BusinessResource.CommonResource, "Msg0156") & "|"
                             bResult = False
                             Exit Function
-                        Case ChequeBookStatusEnum.ChqUnIssued
+                        Case ChequeBookStatusEnum.Available
                             'Cheque Has Not been Issued
                             ErrorStr &= GetBusinessMessage(BusinessResource.CommonResource, "Msg0157") & "|"
                             bResult = False
                             Exit Function
-                        Case ChequeBookStatusEnum.ChqStopPayment
+                        Case ChequeBookStatusEnum.StopPayment
                             'Stop Payment Has been marked for this Cheque Number
                             ErrorStr &= GetBusinessMessage(BusinessResource.CommonResource, "Msg0158") & "|"
                             bResult = False

@@ -699,23 +699,23 @@ Partial Public Class bChangeHistory
     Private Function GetProcessName(ByVal intScreenId As Solroza.Banking.CBS.Enums.EnumClass.AccountOpeningProcessEnum) As String
         Try
             'Return the Object Name of the screen on which the Record has been made
-            If intScreenId = AccountOpeningProcessEnum.GeneralScreen Then
+            If intScreenId = AccountOpeningProcessEnum.GeneralDetails Then
                 GetProcessName = "General"
-            ElseIf intScreenId = AccountOpeningProcessEnum.Joint Then
+            ElseIf intScreenId = AccountOpeningProcessEnum.JointNames Then
                 GetProcessName = "Joint Names"
             ElseIf intScreenId = AccountOpeningProcessEnum.Nominee Then
                 GetProcessName = "Nominees"
-            ElseIf intScreenId = AccountOpeningProcessEnum.Signatory Then
+            ElseIf intScreenId = AccountOpeningProcessEnum.Signatures Then
                 GetProcessName = "Signatories"
             ElseIf intScreenId = AccountOpeningProcessEnum.Remarks Then
                 GetProcessName = "Remarks"
-            ElseIf intScreenId = AccountOpeningProcessEnum.POW Then
+            ElseIf intScreenId = AccountOpeningProcessEnum.PowerOfAttorney Then
                 GetProcessName = "Power of Attorney"
-            ElseIf intScreenId = AccountOpeningProcessEnum.Statistical Then
+            ElseIf intScreenId = AccountOpeningProcessEnum.StatisticsCodes Then
                 GetProcessName = "Statistical Codes"
-            ElseIf intScreenId = AccountOpeningProcessEnum.Limit Then
+            ElseIf intScreenId = AccountOpeningProcessEnum.LimitsAndSecurity Then
                 GetProcessName = "Limit & Security"
-            ElseIf intScreenId = AccountOpeningProcessEnum.Surety Then
+            ElseIf intScreenId = AccountOpeningProcessEnum.SuretyNames Then
                 GetProcessName = "Surety"
             ElseIf intScreenId = AccountOpeningProcessEnum.Loan Then
                 GetProcessName = "Loan"
@@ -723,7 +723,7 @@ Partial Public Class bChangeHistory
                 GetProcessName = "Disbursement"
             ElseIf intScreenId = AccountOpeningProcessEnum.RepaySchedule Then
                 GetProcessName = "Repayment Schedule"
-            ElseIf intScreenId = AccountOpeningProcessEnum.TDLink Then
+            ElseIf intScreenId = AccountOpeningProcessEnum.TDLinking Then
                 GetProcessName = "TDLink"
             ElseIf intScreenId = AccountOpeningProcessEnum.Charges Then
                 GetProcessName = "Charges"

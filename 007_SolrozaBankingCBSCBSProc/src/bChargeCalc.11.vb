@@ -297,7 +297,7 @@ Partial Public Class bChargeCalc
             ' the flags pick one of four types; for example, balance based with odd days gives
             ' AverageLive.
             If lCharges.IsPeriodical = "1" Then
-                GetFunctionType = ChgCalFunction.Periodical
+                GetFunctionType = ChgCalFunction.PeriodicalCharge
             ElseIf lApplyOnOddDays = True And lApplyOnBalance = True Then
                 GetFunctionType = ChgCalFunction.AverageLive
             ElseIf lApplyOnOddDays = True And lApplyOnBalance = False Then
@@ -449,7 +449,7 @@ Partial Public Class bChargeCalc
                 lApplyOnOddDays = True
             End If
             If lCharges.IsPeriodical = "1" Then
-                GetFunTypeForGivenPatnSubPat = ChgCalFunction.Periodical
+                GetFunTypeForGivenPatnSubPat = ChgCalFunction.PeriodicalCharge
             ElseIf lApplyOnOddDays = True And lApplyOnBalance = True Then
                 GetFunTypeForGivenPatnSubPat = ChgCalFunction.AverageLive
             ElseIf lApplyOnOddDays = True And lApplyOnBalance = False Then

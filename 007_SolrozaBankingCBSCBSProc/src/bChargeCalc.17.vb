@@ -60,7 +60,7 @@ Partial Public Class bChargeCalc
             bobjSTaxSubPattern = New bChargesSubPatternSTaxMst()
 
             If bobjSTaxSubPattern.GetRecord(pPatternNo, pSubPatternNo) = True Then
-                If bobjSTaxSubPattern.Status <> GetRecordConditionEnum.RecordDeleted Then
+                If bobjSTaxSubPattern.Status <> GetRecordConditionEnum.Only_Deleted_Records Then
 
                     pServiceTaxApplicable = True
 

@@ -52,7 +52,7 @@ Partial Public Class bChargeCalc
                     Dim BalBelowMinimumCh As Integer = 0
                     Dim NumberOfTimeWithBalBelowMin As Integer = 0
                     ' Closed accounts are processed only when CalculateInOpAc is True.
-                    If (.Status <> AccountStatusEnum.Closed) Or CalculateInOpAc = True Then
+                    If (.Status <> AccountStatusEnum.AccountClosed) Or CalculateInOpAc = True Then
                         mOpeningDate = Startdate
                         If .OpeningDate > mOpeningDate Then
                             mOpeningDate = CDate(.OpeningDate)

@@ -160,7 +160,7 @@ Partial Public Class bChargeCalc
                 'Check Account Status
                 If .Item("Status") IsNot DBNull.Value Then
                     Select Case .Item("Status")
-                        Case AccountStatusEnum.Closed
+                        Case AccountStatusEnum.AccountClosed
                             objDaily.ErrorStr = objDaily.ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0022") & "|"
                             Return False
                         Case AccountStatusEnum.Transfered

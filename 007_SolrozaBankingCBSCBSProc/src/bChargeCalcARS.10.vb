@@ -429,7 +429,7 @@ ErrLine:
             ' example, base flag True with application flag False gives chrFlatAndF, and both
             ' False gives chrLeaveFlat.
             If cChgMas.IsPeriodical = "1" Then
-                GetFunctionType = ChgCalFunction.chrPeriodical
+                GetFunctionType = ChgCalFunction.PeriodicalCharge
             ElseIf lngIsBaseType And lngIsApplicationAmtType Then
                 GetFunctionType = ChgCalFunction.chrFlatAndADP
             ElseIf lngIsBaseType And Not lngIsApplicationAmtType Then

@@ -64,7 +64,7 @@ Partial Public Class bChargeCalcARS
 
             If oSTax.GetRecord(pPatternNo, pSubPatternNo) Then
 
-                If oSTax.Status <> GetRecordConditionEnum.RecordDeleted Then 'if Record is not deleted
+                If oSTax.Status <> GetRecordConditionEnum.Only_Deleted_Records Then 'if Record is not deleted
                     pServiceTaxApplicable = True
                     pOutTaxCalcInd = oSTax.TaxCalcInd
                     mTaxHeadCode = oSTax.STaxCode

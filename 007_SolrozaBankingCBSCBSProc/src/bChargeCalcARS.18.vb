@@ -83,7 +83,7 @@ Partial Public Class bChargeCalcARS
                 mCreditCount = 0
                 mFlag = 0
                 ' Closed accounts are skipped unless CalculateInOpAc is set.
-                If acmaster.Status <> Solroza.Banking.CBS.Enums.EnumClass.AccountStatusEnum.Closed Or CalculateInOpAc = True Then
+                If acmaster.Status <> Solroza.Banking.CBS.Enums.EnumClass.AccountStatusEnum.AccountClosed Or CalculateInOpAc = True Then
 
                     mainTable = ""
                     mMinimumBalLimt = 0

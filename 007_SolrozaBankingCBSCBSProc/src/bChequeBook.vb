@@ -984,7 +984,7 @@ Public Class bChequeBook
 
                         If rsLisToIssueCheck.Rows(i).IsNull("Status") = False Then
 
-                            If rsLisToIssueCheck.Rows(i)("Status") = CBS.Enums.EnumClass.AccountStatusEnum.Closed Then
+                            If rsLisToIssueCheck.Rows(i)("Status") = CBS.Enums.EnumClass.AccountStatusEnum.AccountClosed Then
                                 rsLisToIssueCheck.Rows(i)("Name") = "(Closed) " & rsLisToIssueCheck.Rows(i)("Name")
                                 strError &= rsLisToIssueCheck.Rows(i)("Acno") & "-Closed|"
                             End If

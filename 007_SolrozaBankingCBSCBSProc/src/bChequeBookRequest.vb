@@ -461,7 +461,7 @@ Public Class bChequeBookRequest
     ''' If no condition is given, it asks for unauthorised requests. A pSpr of 0 is passed through
     ''' unchanged, and the data layer decides what 0 means.
     ''' </summary>
-    Public Function GetUnAuthorisedList(ByVal pBranchCode As Integer, Optional ByVal pGetCondition As Enums.EnumClass.GetRecordConditionEnum = Enums.EnumClass.GetRecordConditionEnum.Unauthorised, Optional ByVal pSpr As Integer = 0) As DataTable
+    Public Function GetUnAuthorisedList(ByVal pBranchCode As Integer, Optional ByVal pGetCondition As Enums.EnumClass.GetRecordConditionEnum = Enums.EnumClass.GetRecordConditionEnum.Only_UnAuthorised, Optional ByVal pSpr As Integer = 0) As DataTable
         Try
             Dim ObjChequeBookRequest As CBSData.dChequeBookRequest = New CBSData.dChequeBookRequest
             GetUnAuthorisedList = ObjChequeBookRequest.GetUnAuthorisedList(pBranchCode, pGetCondition, pSpr)

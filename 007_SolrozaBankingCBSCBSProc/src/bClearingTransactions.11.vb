@@ -63,7 +63,7 @@ Partial Public Class bClearingTransactions
                If gBaseType(Acno) = BaseType.GL And CreditMultiIndicator = 1 Then
                    If objBankParam.GetRecord Then
                        If objBankParam.MutipleCreditGLAcForClg = Acno Then 'Handling CBS-ERROR-CL03-31
-                           MyTrnOption = BookingClgTrnOption.ClgMultipleCrColl
+                           MyTrnOption = BookingClgTrnOption.MulipleCreditAcBookingClearing
                        End If
                    End If
                End If

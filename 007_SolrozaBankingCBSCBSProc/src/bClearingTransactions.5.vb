@@ -109,7 +109,7 @@ Partial Public Class bClearingTransactions
                         ' here. A frozen account is rejected for both 1 and 2; only a dormant
                         ' one depends on the value.
                         If intRes > 0 Then '1=Posting allow with Warning Message,2=Posting not allow with Warning Message
-                            If .Status = EnumClass.AccountStatusEnum.Dormant Then
+                            If .Status = EnumClass.AccountStatusEnum.dormantAccounts Then
                                 If intRes = 2 Then
                                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0054") & "|" 'Account is Dormant, Operation is not allowed!
                                     IsValidAccount = False
@@ -117,7 +117,7 @@ Partial Public Class bClearingTransactions
                                 Else
                                     WarningMessages = WarningMessages & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0054") & "|" 'Account is Dormant!
                                 End If
-                            ElseIf .Status = EnumClass.AccountStatusEnum.Freeze Then
+                            ElseIf .Status = EnumClass.AccountStatusEnum.Frozen Then
                                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0055") & "|" 'Account is Freezed, Operation is not allowed!
                                 IsValidAccount = False
                                 Exit Function

@@ -333,7 +333,7 @@ Public Class bDailyAgent
 
     Public Function GetRecord(ByVal pBranchCode As Integer, _
         ByVal pAgentCode As Integer, _
-        Optional ByVal pGetCondition As Enums.EnumClass.GetRecordConditionEnum = Enums.EnumClass.GetRecordConditionEnum.gRecEquals, _
+        Optional ByVal pGetCondition As Enums.EnumClass.GetRecordConditionEnum = Enums.EnumClass.GetRecordConditionEnum.ForEqual, _
         Optional ByVal PGetRecReason As Enums.EnumClass.GetRecordReasonEnum = Enums.EnumClass.GetRecordReasonEnum.gRrFill, _
         Optional ByVal dt As DataTable = Nothing) As Boolean
         Dim lclsDataList As dDailyAgent
@@ -410,7 +410,7 @@ Public Class bDailyAgent
         End Try
     End Function
 
-    Public Function GetList(ByVal pBranchCode As Integer, Optional ByVal pGetCondition As Enums.EnumClass.GetRecordConditionEnum = Enums.EnumClass.GetRecordConditionEnum.gRecEquals) As DataTable
+    Public Function GetList(ByVal pBranchCode As Integer, Optional ByVal pGetCondition As Enums.EnumClass.GetRecordConditionEnum = Enums.EnumClass.GetRecordConditionEnum.ForEqual) As DataTable
         Try
             Dim lclsDataList As New dDailyAgent
             GetList = lclsDataList.GetList(pBranchCode, pGetCondition)
@@ -780,7 +780,7 @@ Public Class bDailyAgent
         End Try
     End Function
 
-    Public Function GetListMergeCodeName(ByVal pBranchCode As Integer, Optional ByVal pGetCondition As Enums.EnumClass.GetRecordConditionEnum = Enums.EnumClass.GetRecordConditionEnum.gRecEquals) As DataTable
+    Public Function GetListMergeCodeName(ByVal pBranchCode As Integer, Optional ByVal pGetCondition As Enums.EnumClass.GetRecordConditionEnum = Enums.EnumClass.GetRecordConditionEnum.ForEqual) As DataTable
         Try
             Dim lclsDataList As New dDailyAgent
             GetListMergeCodeName = lclsDataList.GetListMergeCodeName(pBranchCode, pGetCondition)

@@ -594,7 +594,7 @@ Public Class bDailyDepositTransaction
 
 					' When the agent record is not found, the balance check is skipped and the
 					' agent's rows are still processed.
-					If objBDailyAgent.GetRecord(pBranchCode, pStartAgentCode, GetRecordConditionEnum.enmAll, GetRecordReasonEnum.enmForDetails) Then
+					If objBDailyAgent.GetRecord(pBranchCode, pStartAgentCode, GetRecordConditionEnum.All_Records, GetRecordReasonEnum.enmForDetails) Then
 						' Agents with AllowDebit 0 may never take the collection account below
 						' zero. Agents that allow debit may do so when the account type's
 						' withdrawal passing is enmPassingSOD or the account's passing indicator
@@ -939,7 +939,7 @@ Public Class bDailyDepositTransaction
 				For Each objectDrTemp In lDTSumTmp.Rows
 					lngCounterTemp = lngCounterTemp + 1
 					If lngCurrentCode <> IIf(lDTSumTmp.Rows.Count <> 0, 0, lDTSumTmp.Rows(0)("AgentCode")) Or lngCounterTemp = 1 Then
-						mDayAgent.GetRecord(lDTSumTmp.Rows(0)("BranchCode"), lngCurrentCode, GetRecordConditionEnum.enmAll, GetRecordReasonEnum.enmForAgentCom)
+						mDayAgent.GetRecord(lDTSumTmp.Rows(0)("BranchCode"), lngCurrentCode, GetRecordConditionEnum.All_Records, GetRecordReasonEnum.enmForAgentCom)
 						If pIsfromBranch = False Then
 							vstrMsg = mDayAgent.AgentName & "<BR> "
 						Else
@@ -1077,7 +1077,7 @@ Public Class bDailyDepositTransaction
 			' per row.
 			If dblCollectionAccount = 0 AndAlso strAgentName.Trim = "" Then
 				If mDayAgent.Code <> pAgentCode Then
-					mDayAgent.GetRecord(pBranchCode, pAgentCode, GetRecordConditionEnum.enmAll, GetRecordReasonEnum.enmForAgentCom)
+					mDayAgent.GetRecord(pBranchCode, pAgentCode, GetRecordConditionEnum.All_Records, GetRecordReasonEnum.enmForAgentCom)
 					dblCollectionAccount = mDayAgent.CollectionAccount
 					strAgentName = mDayAgent.AgentName
 				End If
@@ -1176,7 +1176,7 @@ Public Class bDailyDepositTransaction
 			If mDailyTrn Is Nothing Then mDailyTrn = New bDailyTransactions
 			If mDayDepCtrl Is Nothing Then mDayDepCtrl = New bDailyDepositControl
 			If mDayAgent Is Nothing Then mDayAgent = New bDailyAgent
-			If mDayAgent.Code <> pAgentCode Then mDayAgent.GetRecord(pBranchCode, pAgentCode, GetRecordConditionEnum.enmAll, GetRecordReasonEnum.enmForAgentCom)
+			If mDayAgent.Code <> pAgentCode Then mDayAgent.GetRecord(pBranchCode, pAgentCode, GetRecordConditionEnum.All_Records, GetRecordReasonEnum.enmForAgentCom)
 			With mDailyTrn
 				If IsForAgentEntry Then
 					If pSuspenseAcNo > 0 Then
@@ -1277,7 +1277,7 @@ Public Class bDailyDepositTransaction
 			If mDailyTrn Is Nothing Then mDailyTrn = New bDailyTransactions
 			If mDayDepCtrl Is Nothing Then mDayDepCtrl = New bDailyDepositControl
 			If mDayAgent Is Nothing Then mDayAgent = New bDailyAgent
-			If mDayAgent.Code <> pAgentCode Then mDayAgent.GetRecord(pBranchCode, pAgentCode, GetRecordConditionEnum.enmAll, GetRecordReasonEnum.enmForAgentCom)
+			If mDayAgent.Code <> pAgentCode Then mDayAgent.GetRecord(pBranchCode, pAgentCode, GetRecordConditionEnum.All_Records, GetRecordReasonEnum.enmForAgentCom)
 			With mDailyTrn
 				If lblnPass Then
 					.AcNo = pPartyAc
@@ -1371,7 +1371,7 @@ Public Class bDailyDepositTransaction
 			If mDailyTrn Is Nothing Then mDailyTrn = New bDailyTransactions
 			If mDayDepCtrl Is Nothing Then mDayDepCtrl = New bDailyDepositControl
 			If mDayAgent Is Nothing Then mDayAgent = New bDailyAgent
-			If mDayAgent.Code <> pAgentCode Then mDayAgent.GetRecord(pBranchCode, pAgentCode, GetRecordConditionEnum.enmAll, GetRecordReasonEnum.enmForAgentCom)
+			If mDayAgent.Code <> pAgentCode Then mDayAgent.GetRecord(pBranchCode, pAgentCode, GetRecordConditionEnum.All_Records, GetRecordReasonEnum.enmForAgentCom)
 			With mDailyTrn
 				If lblnPass Then
 					.AcNo = pPartyAc
@@ -1436,7 +1436,7 @@ Public Class bDailyDepositTransaction
 
 			' Agent rows are flattened into one string, with fields joined by "^" and rows by "|".
 			' Field 0 is the agent code, and field 1 is the name used in messages.
-			visrAgcode = CStr(GetStrings(lDayAgent.GetList(pBranchCode, GetRecordConditionEnum.enmAll), "^", "|"))
+			visrAgcode = CStr(GetStrings(lDayAgent.GetList(pBranchCode, GetRecordConditionEnum.All_Records), "^", "|"))
 			If visrAgcode = "" Then
 				Return False
 			End If
@@ -1503,7 +1503,7 @@ Public Class bDailyDepositTransaction
 			End If
 
 
-			visrAgcode = CStr(GetStrings(lDayAgent.GetList(pBranchCode, GetRecordConditionEnum.enmAll), "^", "|"))
+			visrAgcode = CStr(GetStrings(lDayAgent.GetList(pBranchCode, GetRecordConditionEnum.All_Records), "^", "|"))
 			If visrAgcode = "" Then
 				Return False
 			End If
@@ -1541,7 +1541,7 @@ Public Class bDailyDepositTransaction
 			mDayAgent = New bDailyAgent
 			lObjDdTrn = New dDailyDepositTransaction
 
-			If mDayAgent.GetRecord(pBranchCode, pAgentCode, GetRecordConditionEnum.enmAll, GetRecordReasonEnum.enmForAgentCom) Then
+			If mDayAgent.GetRecord(pBranchCode, pAgentCode, GetRecordConditionEnum.All_Records, GetRecordReasonEnum.enmForAgentCom) Then
 				lngCollectionAcNo = mDayAgent.CollectionAccount
 				GetDistributedAmountByOtherAgents = lObjDdTrn.GetDistributedAmountByOtherAgents(pAgentCode, pEffDate, lngCollectionAcNo)
 			Else
@@ -1564,7 +1564,7 @@ Public Class bDailyDepositTransaction
 
 			mDayAgent = New bDailyAgent
 			mAccountMaster = New bAccountMaster
-			If mDayAgent.GetRecord(pBranchCode, pAgentCode, GetRecordConditionEnum.enmAll, GetRecordReasonEnum.enmForAgentCom) Then
+			If mDayAgent.GetRecord(pBranchCode, pAgentCode, GetRecordConditionEnum.All_Records, GetRecordReasonEnum.enmForAgentCom) Then
 				If mAccountMaster.GetRecord(mDayAgent.CollectionAccount, True) Then
 					GetClearBalInCollAc = mAccountMaster.ClearBalance
 				End If
@@ -1627,7 +1627,7 @@ Public Class bDailyDepositTransaction
 					' Agent details and the charge-code-211 pattern are fetched only when the
 					' agent code changes, so rows are expected to be grouped by agent.
 					If slngTemp <> dr("AgentCode") Then
-						If mDayAgent.GetRecord(pBranchCode, dr("AgentCode"), GetRecordConditionEnum.enmAll, GetRecordReasonEnum.enmForAgentCom) Then
+						If mDayAgent.GetRecord(pBranchCode, dr("AgentCode"), GetRecordConditionEnum.All_Records, GetRecordReasonEnum.enmForAgentCom) Then
 							lngAgCode = mDayAgent.AccountCode
 							slngTmp = CShort(Me(lngAgCode))
 							strSubPattern = mDayAgent.CommSubPatternNo
@@ -1909,7 +1909,7 @@ Public Class bDailyDepositTransaction
 							pStrAgentsProcessed = pStrAgentsProcessed & "," & RwTmp("AgentCode")
 						End If
 
-						If lDayAgent.GetRecord(pBranchCode, RwTmp("AgentCode"), GetRecordConditionEnum.enmAll, GetRecordReasonEnum.enmForAgentCom) Then
+						If lDayAgent.GetRecord(pBranchCode, RwTmp("AgentCode"), GetRecordConditionEnum.All_Records, GetRecordReasonEnum.enmForAgentCom) Then
 							dblAgentAcNo = lDayAgent.AccountCode
 							lngAgCode = CShort(Me(dblAgentAcNo))
 							strSubPattern = lDayAgent.CommSubPatternNo
@@ -1970,7 +1970,7 @@ Public Class bDailyDepositTransaction
 
 						RaiseEvent ProcessAcNo(RwTmp("AgentCode"))
 
-						If lDayAgent.GetRecord(pBranchCode, RwTmp("AgentCode"), GetRecordConditionEnum.enmAll, GetRecordReasonEnum.enmForAgentCom) Then
+						If lDayAgent.GetRecord(pBranchCode, RwTmp("AgentCode"), GetRecordConditionEnum.All_Records, GetRecordReasonEnum.enmForAgentCom) Then
 							' Agents without an account code are reported and skipped. Their codes
 							' are still in pStrAgentsProcessed, so they still get marked.
 							If IsDBNull(lDayAgent.AccountCode) Or lDayAgent.AccountCode = 0 Then
@@ -2117,7 +2117,7 @@ Public Class bDailyDepositTransaction
 	Private Function UpdateDailyAgent(ByVal pAgentCode As Integer, ByVal pEntryDate As Object, ByVal pBranchCode As Integer) As Boolean
 		Try
 			With mDayAgent
-				If .GetRecord(pBranchCode, pAgentCode, GetRecordConditionEnum.enmAll, GetRecordReasonEnum.enmForAgentCom) Then
+				If .GetRecord(pBranchCode, pAgentCode, GetRecordConditionEnum.All_Records, GetRecordReasonEnum.enmForAgentCom) Then
 					.LastCreditDate = pEntryDate
 					.IsForBalanceUpdate = True
 					.InsertUpdateRecord(DataUpdateEnum.Update)
@@ -2139,7 +2139,7 @@ Public Class bDailyDepositTransaction
 		Try
 			If mDayAgent Is Nothing Then mDayAgent = New bDailyAgent : blnCreated = True
 			With mDayAgent
-				If .GetRecord(pBranchCode, pAgentCode, GetRecordConditionEnum.enmAll, GetRecordReasonEnum.enmForAgentCom) Then
+				If .GetRecord(pBranchCode, pAgentCode, GetRecordConditionEnum.All_Records, GetRecordReasonEnum.enmForAgentCom) Then
 					.EntryDate = pEntryDate
 					.IsForBalanceUpdate = True
 					.InsertUpdateRecord(DataUpdateEnum.Update)
@@ -2187,7 +2187,7 @@ Public Class bDailyDepositTransaction
 			objChargeCalc = New bChargeCalc
 			ReverseCommOnPremature = True
 			'*******************************GETTING PARAMETER DETAILS
-			If objDailyDepCtrl.GetRecord(GetRecordConditionEnum.enmAll, GetRecordReasonEnum.enmForAgentCom) Then
+			If objDailyDepCtrl.GetRecord(GetRecordConditionEnum.All_Records, GetRecordReasonEnum.enmForAgentCom) Then
 				If objDailyDepCtrl.PremPtyRecPLAc = 0 Then
 					ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0429") & "|"
 					Return False
@@ -2207,7 +2207,7 @@ Public Class bDailyDepositTransaction
 				End If
 			End With
 
-			If Not objDailyAgent.GetRecord(pBranchCode, lngAgentCode, GetRecordConditionEnum.enmAll, GetRecordReasonEnum.enmForAgentCom) Then
+			If Not objDailyAgent.GetRecord(pBranchCode, lngAgentCode, GetRecordConditionEnum.All_Records, GetRecordReasonEnum.enmForAgentCom) Then
 				ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0432") & "|"
 				Return False
 			Else
@@ -2681,7 +2681,7 @@ Public Class bDailyDepositTransaction
 
 						RaiseEvent ProcessAcNo(RwTmp("AgentCode"))
 
-						If lDayAgent.GetRecord(pBranchCode, RwTmp("AgentCode"), GetRecordConditionEnum.enmAll, GetRecordReasonEnum.enmForAgentCom) Then
+						If lDayAgent.GetRecord(pBranchCode, RwTmp("AgentCode"), GetRecordConditionEnum.All_Records, GetRecordReasonEnum.enmForAgentCom) Then
 							If IsDBNull(lDayAgent.AccountCode) Or lDayAgent.AccountCode = 0 Then
 								RaiseEvent MsgInfo(String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0428"), lDayAgent.AgentName))
 							Else
@@ -2763,7 +2763,7 @@ Public Class bDailyDepositTransaction
 			If mDailyTrn Is Nothing Then mDailyTrn = New bDailyTransactions
 			If mDayDepCtrl Is Nothing Then mDayDepCtrl = New bDailyDepositControl
 			If mDayAgent Is Nothing Then mDayAgent = New bDailyAgent
-			If mDayAgent.Code <> pAgentCode Then mDayAgent.GetRecord(pBranchCode, pAgentCode, GetRecordConditionEnum.enmAll, GetRecordReasonEnum.enmForAgentCom)
+			If mDayAgent.Code <> pAgentCode Then mDayAgent.GetRecord(pBranchCode, pAgentCode, GetRecordConditionEnum.All_Records, GetRecordReasonEnum.enmForAgentCom)
 			With mDailyTrn
 				If lblnPass Then
 					.AcNo = pPartyAc

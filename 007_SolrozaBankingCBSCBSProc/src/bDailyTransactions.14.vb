@@ -59,7 +59,7 @@ Partial Public Class bDailyTransactions
                     If RemitDetails.IsForConstituentBank = 1 And _BankNature = BankNatureEnum.ApexBank Then
                         ParamsType = RemittanceParam.DDByBranch
                     Else
-                        ParamsType = RemittanceParam.MT
+                        ParamsType = RemittanceParam.Mail_Transfer
                     End If
                 ElseIf mvarVoucherType = VoucherTypesEnum.Fxr Then
                     ParamsType = RemittanceParam.Fxr

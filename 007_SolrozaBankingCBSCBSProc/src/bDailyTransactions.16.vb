@@ -123,7 +123,7 @@ Partial Public Class bDailyTransactions
 				' ConvFromAcNo/DepNo is not found, nothing is closed and no message is added.
 				If pIsFDConversion = True Then
 					If .GetRecord(ConvFromAcNo, DepNo, 0, Nothing, 0, 0) Then
-						.Status = AccountStatusEnum.Closed
+						.Status = AccountStatusEnum.AccountClosed
 						ReturnValue = .InsertUpdateRecord(DataUpdateEnum.Update)
 						If ReturnValue = False Then
 							ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0243") & "|"
@@ -422,7 +422,7 @@ Partial Public Class bDailyTransactions
 											' authorisation. Other process types leave it open.
 											Case VoucherTypesEnum.FixedDepositConversion
 												If TrnProcessType = TransProcessEnum.Authorisation Then
-													Accounts.DepositMaster.Status = AccountStatusEnum.Closed
+													Accounts.DepositMaster.Status = AccountStatusEnum.AccountClosed
 													Status = Accounts.DepositMaster.InsertUpdateRecord(DataUpdateEnum.Update)
 												End If
 										End Select
@@ -501,7 +501,7 @@ Partial Public Class bDailyTransactions
 
 										' Rejecting an FD opening credit closes the deposit
 										' created when the entry was made.
-										.DepositMaster.Status = AccountStatusEnum.Closed
+										.DepositMaster.Status = AccountStatusEnum.AccountClosed
 										Status = .DepositMaster.InsertUpdateRecord(DataUpdateEnum.Update)
 										If Status = False Then
 											Err.Raise(vbObjectError, g_modName, GetBusinessMessage(BusinessResource.TransResource, "Trn0245"))
@@ -601,7 +601,7 @@ Partial Public Class bDailyTransactions
 					GoTo ExitFunction
 				End If
 
-				If Accounts.Status = AccountStatusEnum.Closed Then
+				If Accounts.Status = AccountStatusEnum.AccountClosed Then
 					ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0022") & "|"
 					Return False
 				End If
@@ -611,7 +611,7 @@ Partial Public Class bDailyTransactions
 					Return False
 				End If
 
-				If Accounts.DepositMaster.Status = AccountStatusEnum.Closed Then
+				If Accounts.DepositMaster.Status = AccountStatusEnum.AccountClosed Then
 					ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0081") & "|"
 					Return False
 				End If

@@ -75,7 +75,7 @@ Partial Public Class bDailyTransactions
                 If .ScheduleType = "" Then
                     IsValidHOPayment = False
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0174") & "|"
-                ElseIf Not IsValidScheduleNumber(mvarBranchCode, .ScheduleType, mvarAcNo, "DR", RemittanceParam.DD) Then
+                ElseIf Not IsValidScheduleNumber(mvarBranchCode, .ScheduleType, mvarAcNo, "DR", RemittanceParam.DemandDraft) Then
                     IsValidHOPayment = False
                 End If
 

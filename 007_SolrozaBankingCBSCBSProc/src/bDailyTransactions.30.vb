@@ -33,7 +33,7 @@ Partial Public Class bDailyTransactions
                         IsValidNewLoanReversalAc = False
                     End If
                     Select Case .Status
-                        Case AccountStatusEnum.Closed
+                        Case AccountStatusEnum.AccountClosed
                             ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0022") & "|"
                             IsValidNewLoanReversalAc = False
                         Case AccountStatusEnum.Written_off

@@ -86,23 +86,23 @@ Partial Public Class bDailyTransactions
          ' Type 1 and type 2 pick their charge type from the remittance kind. Any other
          ' pCommExchType returns 0 with no charge computed.
          If pCommExchType = 1 Then
-            If pRType = Enums.EnumClass.RemittanceParam.DD Then
+            If pRType = Enums.EnumClass.RemittanceParam.DemandDraft Then
                intChgType = 31
             End If
-            If pRType = Enums.EnumClass.RemittanceParam.PO Then
+            If pRType = Enums.EnumClass.RemittanceParam.PayOrder Then
                intChgType = 35
             End If
-            If pRType = Enums.EnumClass.RemittanceParam.MT Or pRType = Enums.EnumClass.RemittanceParam.TT Then
+            If pRType = Enums.EnumClass.RemittanceParam.Mail_Transfer Or pRType = Enums.EnumClass.RemittanceParam.Telegraphic_Transfer Then
                intChgType = 39
             End If
             ' The service tax figures come back through the ByRef pOut parameters, filled in by
             ' the charge calculator.
             CalculateCommission_Exchange = objChgCalc.GetRunTimeChgForPatternSubPattern(pAcno, intChgType, pPatNo, pSubPatNo, dblPLAcno, pAmt, pAmt, 0, False, False, pDefChg_CommAmt, pOutServiceTax, pOutServiceTaxInfo, pOutServiceTaxVouchInfo, 0, False, 0, 0)
          ElseIf pCommExchType = 2 Then
-            If pRType = Enums.EnumClass.RemittanceParam.DD Then
+            If pRType = Enums.EnumClass.RemittanceParam.DemandDraft Then
                intChgType = 175
             End If
-            If pRType = Enums.EnumClass.RemittanceParam.PO Then
+            If pRType = Enums.EnumClass.RemittanceParam.PayOrder Then
                intChgType = 175
             End If
             CalculateCommission_Exchange = objChgCalc.GetRunTimeChgForPatternSubPattern(pAcno, intChgType, pPatNo, pSubPatNo, dblPLAcno, pAmt, pAmt, 0, False, False, pDefChg_CommAmt, pOutServiceTax, pOutServiceTaxInfo, pOutServiceTaxVouchInfo, 0, False, 0, 0)

@@ -1330,7 +1330,7 @@ SkipInterestToPL:
                             ' AdjWithdrawal closes the deposit only when part withdrawals equal
                             ' the deposit within 0.001. Example: 10000 against 9999.9995 closes.
                             If Math.Abs(.DepositAmount - .PartWithdrawal) <= 0.001 Then
-                                .Status = EnumClass.AccountStatusEnum.asClose
+                                .Status = EnumClass.AccountStatusEnum.AccountClosed
                                 .ClosingAmount = mAmount
                                 .ClosingDate = mvarTrnDate
                             End If
@@ -1338,16 +1338,16 @@ SkipInterestToPL:
 
                             ' Closing and premature always close on a debit nature, recording
                             ' mAmount as ClosingAmount.
-                            .Status = EnumClass.AccountStatusEnum.asClose
+                            .Status = EnumClass.AccountStatusEnum.AccountClosed
                             .ClosingAmount = mAmount
                             .ClosingDate = mvarTrnDate
                         ElseIf mAccountType = EnumClass.VoucherTypesEnum.AccountPremature Then
-                            .Status = EnumClass.AccountStatusEnum.asClose
+                            .Status = EnumClass.AccountStatusEnum.AccountClosed
                             .ClosingAmount = mAmount
                             .ClosingDate = mvarTrnDate
                         ElseIf Math.Abs((.DepositAmount - .PartWithdrawal) - mvarAmountDebitCredit) <= 0.001 Or Math.Abs((.DepositAmount - .PartWithdrawal) - (mvarAmountDebitCredit - (mvarInterestDebitToAccount - mInterestAccrued))) <= 0.001 Then
                             If mAccountType <> EnumClass.VoucherTypesEnum.AccountLoanAdjustment OrElse _BankNature <> EnumClass.BankNatureEnum.NBFC Then
-                                .Status = EnumClass.AccountStatusEnum.asClose
+                                .Status = EnumClass.AccountStatusEnum.AccountClosed
                                 .ClosingAmount = mAmount
                                 .ClosingDate = mvarTrnDate
                             End If

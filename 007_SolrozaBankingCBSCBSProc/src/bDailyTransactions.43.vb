@@ -525,7 +525,7 @@ Partial Public Class bDailyTransactions
                 End With
 
                 '-----CHECK FOR ACCOUNT STATUS: FROZEN, DORMANT
-                If (Accounts.Status = EnumClass.AccountStatusEnum.Freeze Or Accounts.Status = EnumClass.AccountStatusEnum.Dormant) = True Then
+                If (Accounts.Status = EnumClass.AccountStatusEnum.Frozen Or Accounts.Status = EnumClass.AccountStatusEnum.dormantAccounts) = True Then
                     If Not mvarReturnReasons.Contains("16") Then
                         mvarReturnReasons.Add("16")
                     End If

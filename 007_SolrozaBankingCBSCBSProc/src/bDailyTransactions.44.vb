@@ -63,7 +63,7 @@ Partial Public Class bDailyTransactions
                 End If
             End If
 
-            If objAccount.Status = AccountStatusEnum.Closed Then
+            If objAccount.Status = AccountStatusEnum.AccountClosed Then
                 ErrorStr = pDebitAcNo & " - " & GetBusinessMessage(BusinessResource.TransResource, "Trn0022")
                 Return False
             End If
@@ -94,7 +94,7 @@ Partial Public Class bDailyTransactions
                     Return False
                 End If
             End If
-            If objAccount.Status = AccountStatusEnum.Closed Then
+            If objAccount.Status = AccountStatusEnum.AccountClosed Then
                 ErrorStr = pCreditAcNo & " - " & GetBusinessMessage(BusinessResource.TransResource, "Trn0022")
                 Return False
             End If

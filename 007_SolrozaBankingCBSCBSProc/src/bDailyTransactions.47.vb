@@ -425,7 +425,7 @@ Partial Public Class bDailyTransactions
                             ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0022") & "|"
                             isValidAccount = False
                         End If
-                    Case AccountStatusEnum.InOperative
+                    Case AccountStatusEnum.InOperativeAccount
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0023") & "|"
                         isValidAccount = False
                     Case AccountStatusEnum.asPartialFreezed

@@ -82,7 +82,7 @@ Partial Public Class bDailyTransactions
             ' and can add more messages.
             Select Case myAccount.Status
 
-                Case EnumClass.AccountStatusEnum.Closed
+                Case EnumClass.AccountStatusEnum.AccountClosed
                     ' A closed account is accepted only when the voucher comes from the
                     ' Agriculture module.
                     If mvarVoucherTakenFrom = EnumClass.ModuleTypesEnum.Agriculture Then
@@ -96,7 +96,7 @@ Partial Public Class bDailyTransactions
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0023") & "|"
                     blnValidAc = False
 
-                Case EnumClass.AccountStatusEnum.Inoperative
+                Case EnumClass.AccountStatusEnum.InOperativeAccount
 
                     ' An inoperative account rejects only the three debit natures listed here,
                     ' and not when TrnType is 15.
@@ -675,7 +675,7 @@ Partial Public Class bDailyTransactions
                             Else
                                 WarningMessages = WarningMessages & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0054") & "|"
                             End If
-                        ElseIf myAccount.Status = AccountStatusEnum.Dormant Then
+                        ElseIf myAccount.Status = AccountStatusEnum.dormantAccounts Then
                             ' Dormant accounts accept only TrnType 15 and 21 while the rule is
                             ' on.
                             If TrnType <> 15 AndAlso TrnType <> 21 Then
@@ -691,7 +691,7 @@ Partial Public Class bDailyTransactions
 
                         End If
 
-                        If myAccount.Status = AccountStatusEnum.Dormant Or intDay > myAccount.AccountType.DormentPeriod Then
+                        If myAccount.Status = AccountStatusEnum.dormantAccounts Or intDay > myAccount.AccountType.DormentPeriod Then
                             WarningMessages = WarningMessages & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0055") & "|"
 
                         End If

@@ -206,7 +206,7 @@ wteltevia:
                     ' stays on.
                     If myAccount.DepositMaster.SchemeNature.ToUpper = "D" Then
                         Dim DailyDepCtrlDal As New bDailyDepositControl
-                        If DailyDepCtrlDal.GetRecordByAccountType(myAccount.AcType, EnumClass.GetRecordConditionEnum.whereAcType, EnumClass.GetRecordReasonEnum.ForView, Nothing) Then
+                        If DailyDepCtrlDal.GetRecordByAccountType(myAccount.AcType, EnumClass.GetRecordConditionEnum.whereAcType, EnumClass.GetRecordReasonEnum.ForViewing, Nothing) Then
                             If DailyDepCtrlDal.CashWithdrawLimitChecking = 0 Then
                                 IsDepChrChk = False
                             End If

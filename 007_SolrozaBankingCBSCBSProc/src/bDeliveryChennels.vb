@@ -38,7 +38,7 @@ Public Class bDeliveryChennels
             Dim l_bCities As bCities
             l_bCities = New bCities
             l_bCities = New bCities
-            GetCityList = l_bCities.GetList(myListOptions.bcoByCode)
+            GetCityList = l_bCities.GetList(myListOptions.byCode)
             l_bCities = Nothing
 
         Catch excp As Exception
@@ -457,7 +457,7 @@ ExitProc:
             l_bBalances = New bBalances
             l_rsQueue = New DataTable
             With l_bDeliveryChannelRights
-                If .GetLimits(pChannelID, eDeliveryChnlOpts.OptPartyStmtTrx, _
+                If .GetLimits(pChannelID, eDeliveryChnlOpts.PARTYSTMT, _
                               pAcno, pUserLevel, l_MaxAmt, l_OptLevel) Then
                     If pUserLevel > l_OptLevel Then
                         ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0478") & "|" & Trim(l_bDeliveryChannelRights.WarningStr)
@@ -576,7 +576,7 @@ ExitProc:
             l_bDeliveryChannelRights = New bDeliveryChannelRights
             l_dDeliveryChannels = New CBSData.dDeliveryChennels
             With l_bDeliveryChannelRights
-                If .GetLimits(pChannelID, eDeliveryChnlOpts.OptStopPayment, _
+                If .GetLimits(pChannelID, eDeliveryChnlOpts.STOPPAYMENT, _
                               pAcno, pUserLevel, l_MaxAmt, l_OptLevel) Then
                     If pUserLevel > l_OptLevel Then
                         ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0478") & "|" & Trim(l_bDeliveryChannelRights.WarningStr)

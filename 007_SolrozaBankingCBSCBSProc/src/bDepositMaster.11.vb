@@ -449,7 +449,7 @@ cleanup:
                 ' gives -240.
                 If DailyDepPayment AndAlso CDate(DepositDate).AddMonths(6) > lMaturityDate AndAlso GetBankNature() = EnumClass.BankNatureEnum.VallaLor Then
 
-                    If objAgent.GetRecord(BranchCode, Agent, EnumClass.GetRecordConditionEnum.eOPEN_AGENT, EnumClass.GetRecordReasonEnum.eAuthorise, Nothing) Then
+                    If objAgent.GetRecord(BranchCode, Agent, EnumClass.GetRecordConditionEnum.eOPEN_AGENT, EnumClass.GetRecordReasonEnum.gRrAuthorisation, Nothing) Then
                         Dim objCh As New dChargeCalc
                         ds = objCh.GetPatSubPatSlabs(objAgent.CommPattern, objAgent.CommSubPatternNo)
                         ' With no slabs, MAX returns DBNull, and appending "" before Val turns it
@@ -598,19 +598,19 @@ EIX:
 
             Select Case intFunctionRateType
 
-                Case EnumClass.ChgCalFunction.GetChgOnAmtnBThatType
+                Case EnumClass.ChgCalFunction.TransactionCharge
 
                     GetRDPenalCharges = objChrCalc.TrnChgForAmtnBT(Acno, lintChgBranch, strPenalPattern, 53, lintVValue, lintTrnDays _
                                                             , objWorkingDate, dblRate)
-                Case EnumClass.ChgCalFunction.GetChgOnAmtType
+                Case EnumClass.ChgCalFunction.AccountTypeCharge
 
                     GetRDPenalCharges = objChrCalc.TrnChgForAmtTypeOnly(pAcNo, lintChgBranch, strPenalPattern, 53, lintTrnDays _
                                                             , objWorkingDate, dblRate)
-                Case EnumClass.ChgCalFunction.GetChgForBaseType
+                Case EnumClass.ChgCalFunction.BaseTypeCharge
                     GetRDPenalCharges = objChrCalc.TrnChgForBaseTypeOnly(Acno, lintChgBranch, strPenalPattern, 53, lintTrnDays _
                                                             , objWorkingDate, dblRate)
 
-                Case EnumClass.ChgCalFunction.GetChgOnFlat
+                Case EnumClass.ChgCalFunction.Flat
                     GetRDPenalCharges = objChrCalc.TrnChgForFlat(Acno, lintChgBranch, strPenalPattern, 53 _
                                                              , objWorkingDate, dblRate, 0, "", "")
                 ' On a pattern error, the charge calculator's message replaces mvarErrorStr and 0

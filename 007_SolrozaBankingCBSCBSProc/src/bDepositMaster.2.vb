@@ -385,9 +385,9 @@ Partial Public Class bDepositMaster
                 ' Simple interest forces both flags to True in place of PrematureCompoundedreq
                 ' and CalcInterestOnIntRest.
                 If pCalcSimpleInt Then
-                    Interest = GetInterest(EnumClass.TDNatureEnum.PreMature, AccountType, Bal, Months, Days, PrevDate, pTillDate, Math.Abs(IntRate), InterestIndicator, InterestFrequency, CBool(IIf(IsDBNull(InterestReference) Or InterestReference = 0, False, True)), 0, True, True, pCurrencycode, False, 0.0F, 0D)
+                    Interest = GetInterest(EnumClass.TDNatureEnum.PrematureWithdrawal, AccountType, Bal, Months, Days, PrevDate, pTillDate, Math.Abs(IntRate), InterestIndicator, InterestFrequency, CBool(IIf(IsDBNull(InterestReference) Or InterestReference = 0, False, True)), 0, True, True, pCurrencycode, False, 0.0F, 0D)
                 Else
-                    Interest = GetInterest(EnumClass.TDNatureEnum.PreMature, AccountType, Bal, Months, Days, PrevDate, pTillDate, Math.Abs(IntRate), InterestIndicator, InterestFrequency, CBool(IIf(IsDBNull(InterestReference) Or InterestReference = 0, False, True)), 0, PrematureCompoundedreq, CalcInterestOnIntRest, pCurrencycode, False, 0.0F, 0D)
+                    Interest = GetInterest(EnumClass.TDNatureEnum.PrematureWithdrawal, AccountType, Bal, Months, Days, PrevDate, pTillDate, Math.Abs(IntRate), InterestIndicator, InterestFrequency, CBool(IIf(IsDBNull(InterestReference) Or InterestReference = 0, False, True)), 0, PrematureCompoundedreq, CalcInterestOnIntRest, pCurrencycode, False, 0.0F, 0D)
                 End If
 
                 ' GetInterest receives the absolute rate, so the sign of a negative rate is

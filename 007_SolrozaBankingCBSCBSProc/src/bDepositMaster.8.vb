@@ -118,7 +118,7 @@ Partial Public Class bDepositMaster
             End If
             ' The deposit is read with every FD option. A status of 9 rejects the request, as
             ' does any scheme nature other than "F".
-            If GetRecord(dblAcNo, intDepNo, TrnFDOptionEnum.trnfdAll) Then
+            If GetRecord(dblAcNo, intDepNo, TrnFDOptionEnum.AllOption) Then
                 If Status = 9 Then
                     isValidForFdRenRequest = False
                     mvarErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0543") & "|"

@@ -188,7 +188,7 @@ JUMP:
     Public Overloads Function PassRejectTrn(ByVal pnSpr As Short, ByVal pAcNo As Double, ByVal pDepositNo As Short, ByVal pIsForCustody As Boolean, ByVal pIsForRevoke As Boolean, ByVal pntPassReject As TransactionPassRejectEnum) As Boolean
         Try
             PassRejectTrn = False
-            If GetRecord(pAcNo, pDepositNo, TrnFDOptionEnum.None, Nothing, 0, 0) Then
+            If GetRecord(pAcNo, pDepositNo, TrnFDOptionEnum.NoOption, Nothing, 0, 0) Then
                 If pntPassReject = TransactionPassRejectEnum.Pass Then
                     With Me
                         If pIsForCustody Then 'Deposit Receipt in Custody

@@ -498,7 +498,7 @@ Public Class bDocumentReceiveMaster
                     SecurityNatureDesc = objLimitAccount.SecurityNatureDesc
                 End If
 
-                If objLimitAccount.Status = EnumClass.GetRecordConditionEnum.RecordDeleted Then
+                If objLimitAccount.Status = EnumClass.GetRecordConditionEnum.Only_Deleted_Records Then
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0598") & "|"
                     Return False
                 End If

@@ -790,7 +790,7 @@ Public Class bDraftLost
             If OperationType = Enums.EnumClass.RemitTransOperationType.IS_PO Then
                 bcPoStatus = Enums.EnumClass.BCPOStatusEnum.IS_PO
             ElseIf OperationType = Enums.EnumClass.RemitTransOperationType.RE_b_TT_L Then
-                bcPoStatus = Enums.EnumClass.BCPOStatusEnum.REVAL
+                bcPoStatus = Enums.EnumClass.BCPOStatusEnum.Revalidated
             ElseIf OperationType = Enums.EnumClass.RemitTransOperationType.IS_LD Then
                 bcPoStatus = Enums.EnumClass.BCPOStatusEnum.IS_LD
             ElseIf OperationType = Enums.EnumClass.RemitTransOperationType.RE_Inst_TT Then
@@ -802,7 +802,7 @@ Public Class bDraftLost
             ElseIf OperationType = Enums.EnumClass.RemitTransOperationType.IS_Auth_PO Then
                 bcPoStatus = Enums.EnumClass.BCPOStatusEnum.IS_PO
             ElseIf OperationType = Enums.EnumClass.RemitTransOperationType.RE_Auth_PO Then
-                bcPoStatus = Enums.EnumClass.BCPOStatusEnum.REVAL
+                bcPoStatus = Enums.EnumClass.BCPOStatusEnum.Revalidated
             ElseIf OperationType = Enums.EnumClass.RemitTransOperationType.IS_Auth_LD Then
                 bcPoStatus = Enums.EnumClass.BCPOStatusEnum.IS_LD
             ElseIf OperationType = Enums.EnumClass.RemitTransOperationType.RE_Auth_LD Then
@@ -999,15 +999,15 @@ ExitProc:
                 ' checks are skipped.
                 If .fGetRecordOnDDPONo(pBranchId, pAlphaNo, pInstNo, pTrnDate, Enums.EnumClass.RemittanceParam.III_DDBearerCert) Then
                     FromBranchCode = .RemBranchCode
-                    If .InstrumentStatus = Enums.EnumClass.BCPOStatusEnum.DUPLICATE Then
+                    If .InstrumentStatus = Enums.EnumClass.BCPOStatusEnum.BCPODuplicateIssued Then
                         fCanDDBeLost = False
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0607") & vbCrLf & GetBusinessMessage(BusinessResource.CommonResource, "Msg0608")
                     End If
-                    If .InstrumentStatus = Enums.EnumClass.BCPOStatusEnum.RE_Inst_TT Then
+                    If .InstrumentStatus = Enums.EnumClass.BCPOStatusEnum.BCPOCancelled Then
                         fCanDDBeLost = False
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0609") & vbCrLf
                     End If
-                    If .InstrumentStatus = Enums.EnumClass.BCPOStatusEnum.REVAL_AUTH Then
+                    If .InstrumentStatus = Enums.EnumClass.BCPOStatusEnum.BCPOValidated Then
                         fCanDDBeLost = False
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0610") & vbCrLf
 
@@ -1073,21 +1073,21 @@ ExitProc:
                         ' nothing pending. The message includes that entry's BatchNo.
                         If Not IsDBNull(.Rows(0)("TrnType")) Then
                             If Not IsDBNull(.Rows(0)("IsCancelAuthorised")) Then
-                                If .Rows(0)("TrnType") = Enums.EnumClass.BCPOStatusEnum.RE_Inst_TT And .Rows(0)("IsCancelAuthorised") <> 1 Then
+                                If .Rows(0)("TrnType") = Enums.EnumClass.BCPOStatusEnum.BCPOCancelled And .Rows(0)("IsCancelAuthorised") <> 1 Then
                                     ErrorStr = ErrorStr + String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0613"), .Rows(0)("BatchNo"))
                                     fIsDDCancalable = False
                                 End If
                             End If
 
                             If Not IsDBNull(.Rows(0)("IsRevalidationAuthorised")) Then
-                                If .Rows(0)("TrnType") = Enums.EnumClass.BCPOStatusEnum.REVAL_AUTH And .Rows(0)("IsRevalidationAuthorised") <> 1 Then
+                                If .Rows(0)("TrnType") = Enums.EnumClass.BCPOStatusEnum.BCPOValidated And .Rows(0)("IsRevalidationAuthorised") <> 1 Then
                                     ErrorStr = ErrorStr + String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0614"), .Rows(0)("BatchNo"))
                                     fIsDDCancalable = False
                                 End If
                             End If
 
                             If Not IsDBNull(.Rows(0)("IsDuplicateAuthorised")) Then
-                                If .Rows(0)("TrnType") = Enums.EnumClass.BCPOStatusEnum.DUPLICATE And .Rows(0)("IsDuplicateAuthorised") <> 1 Then
+                                If .Rows(0)("TrnType") = Enums.EnumClass.BCPOStatusEnum.BCPODuplicateIssued And .Rows(0)("IsDuplicateAuthorised") <> 1 Then
                                     ErrorStr = ErrorStr + String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0615"), .Rows(0)("BatchNo"))
                                     fIsDDCancalable = False
                                 End If
@@ -1108,15 +1108,15 @@ ExitProc:
                 If .fGetRecordOnDDPONo(pBranchId, pAlphaNo, pInstNo, pTrnDate, Enums.EnumClass.RemittanceParam.III_DDBearerCert) Then
 
                     FromBranchCode = .RemBranchCode
-                    If .InstrumentStatus = Enums.EnumClass.BCPOStatusEnum.DUPLICATE Then
+                    If .InstrumentStatus = Enums.EnumClass.BCPOStatusEnum.BCPODuplicateIssued Then
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0607") & vbCrLf
                         fIsDDCancalable = False
                     End If
-                    If .InstrumentStatus = Enums.EnumClass.BCPOStatusEnum.RE_Inst_TT Then
+                    If .InstrumentStatus = Enums.EnumClass.BCPOStatusEnum.BCPOCancelled Then
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0609") & vbCrLf
                         fIsDDCancalable = False
                     End If
-                    If .InstrumentStatus = Enums.EnumClass.BCPOStatusEnum.REVAL_AUTH Then
+                    If .InstrumentStatus = Enums.EnumClass.BCPOStatusEnum.BCPOValidated Then
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0610") & vbCrLf
                         fIsDDCancalable = False
                     End If
@@ -1326,19 +1326,19 @@ ExitProc:
                         With rsDB
                             If Not IsDBNull(.Rows(0)("TrnType")) Then
                                 If Not IsDBNull(.Rows(0)("IsCancelAuthorised")) Then
-                                    If .Rows(0)("TrnType") = Enums.EnumClass.BCPOStatusEnum.RE_Inst_TT And .Rows(0)("IsCancelAuthorised") <> 1 Then
+                                    If .Rows(0)("TrnType") = Enums.EnumClass.BCPOStatusEnum.BCPOCancelled And .Rows(0)("IsCancelAuthorised") <> 1 Then
                                         ErrorStr = ErrorStr & String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0613"), .Rows(0)("BatchNo")) & vbCrLf
                                         fIsBCPOCancalable = False
                                     End If
                                 End If
                                 If Not IsDBNull(.Rows(0)("IsRevalidationAuthorised")) Then
-                                    If .Rows(0)("TrnType") = Enums.EnumClass.BCPOStatusEnum.REVAL_AUTH And .Rows(0)("IsRevalidationAuthorised") <> 1 Then
+                                    If .Rows(0)("TrnType") = Enums.EnumClass.BCPOStatusEnum.BCPOValidated And .Rows(0)("IsRevalidationAuthorised") <> 1 Then
                                         ErrorStr = ErrorStr & String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0614"), .Rows(0)("BatchNo")) & vbCrLf
                                         fIsBCPOCancalable = False
                                     End If
                                 End If
                                 If Not IsDBNull(.Rows(0)("IsDuplicateAuthorised")) Then
-                                    If .Rows(0)("TrnType") = Enums.EnumClass.BCPOStatusEnum.DUPLICATE And .Rows(0)("IsDuplicateAuthorised") <> 1 Then
+                                    If .Rows(0)("TrnType") = Enums.EnumClass.BCPOStatusEnum.BCPODuplicateIssued And .Rows(0)("IsDuplicateAuthorised") <> 1 Then
                                         ErrorStr = ErrorStr & String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0615"), .Rows(0)("BatchNo")) & vbCrLf
                                         fIsBCPOCancalable = False
                                     End If
@@ -1360,13 +1360,13 @@ ExitProc:
                     If .Status = Enums.EnumClass.BCPOStatusEnum.PAID Then
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0634") & vbCrLf
                         fIsBCPOCancalable = False
-                    ElseIf .Status = Enums.EnumClass.BCPOStatusEnum.RE_Inst_TT Then
+                    ElseIf .Status = Enums.EnumClass.BCPOStatusEnum.BCPOCancelled Then
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0635") & vbCrLf
                         fIsBCPOCancalable = False
                     ElseIf .Status = Enums.EnumClass.BCPOStatusEnum.IS_PO Then
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0636") & vbCrLf
                         fIsBCPOCancalable = False
-                    ElseIf .Status = Enums.EnumClass.BCPOStatusEnum.REVAL Then
+                    ElseIf .Status = Enums.EnumClass.BCPOStatusEnum.Revalidated Then
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0609") & vbCrLf
                         fIsBCPOCancalable = False
                     End If
@@ -1481,12 +1481,12 @@ ExitProc:
 
                 With mPOTrans
                     If OperationType = Enums.EnumClass.RemitTransOperationType.IS_PO Then
-                        .Status = Enums.EnumClass.BCPOStatusEnum.RE_Inst_TT
+                        .Status = Enums.EnumClass.BCPOStatusEnum.BCPOCancelled
                         .Status = Enums.EnumClass.BCPOStatusEnum.IS_PO
                     ElseIf OperationType = Enums.EnumClass.RemitTransOperationType.IS_Auth_PO Then
                         ' Rejecting an issue authorisation sets the pay order to STOP_PAY.
                         If RejectEntry = True Then
-                            .Status = Enums.EnumClass.BCPOStatusEnum.STOP_PAY
+                            .Status = Enums.EnumClass.BCPOStatusEnum.Payment_Stopped
                         Else
                             .Status = Enums.EnumClass.BCPOStatusEnum.IS_PO
                         End If
@@ -1494,7 +1494,7 @@ ExitProc:
                         .Status = Enums.EnumClass.BCPOStatusEnum.IS_LD
                     ElseIf OperationType = Enums.EnumClass.RemitTransOperationType.IS_Auth_LD Then
                         If RejectEntry = True Then
-                            .Status = Enums.EnumClass.BCPOStatusEnum.STOP_PAY
+                            .Status = Enums.EnumClass.BCPOStatusEnum.Payment_Stopped
                         Else
                             .Status = Enums.EnumClass.BCPOStatusEnum.IS_LD
                         End If
@@ -1511,7 +1511,7 @@ ExitProc:
                         If RejectEntry = True Then
                             .Status = Enums.EnumClass.BCPOStatusEnum.IS_PO
                         Else
-                            .Status = Enums.EnumClass.BCPOStatusEnum.REVAL
+                            .Status = Enums.EnumClass.BCPOStatusEnum.Revalidated
                         End If
                     End If
 
@@ -1524,7 +1524,7 @@ ExitProc:
 
                         ElseIf OperationType = Enums.EnumClass.RemitTransOperationType.RE_b_TT_L Then
 
-                            bcPoStatus = Enums.EnumClass.BCPOStatusEnum.REVAL
+                            bcPoStatus = Enums.EnumClass.BCPOStatusEnum.Revalidated
 
                         ElseIf OperationType = Enums.EnumClass.RemitTransOperationType.IS_LD Then
                             bcPoStatus = Enums.EnumClass.BCPOStatusEnum.IS_LD
@@ -1533,7 +1533,7 @@ ExitProc:
                         ElseIf OperationType = Enums.EnumClass.RemitTransOperationType.IS_Auth_PO Then
                             bcPoStatus = Enums.EnumClass.BCPOStatusEnum.IS_PO
                         ElseIf OperationType = Enums.EnumClass.RemitTransOperationType.RE_Auth_PO Then
-                            bcPoStatus = Enums.EnumClass.BCPOStatusEnum.REVAL
+                            bcPoStatus = Enums.EnumClass.BCPOStatusEnum.Revalidated
                         ElseIf OperationType = Enums.EnumClass.RemitTransOperationType.IS_Auth_LD Then
                             bcPoStatus = Enums.EnumClass.BCPOStatusEnum.IS_LD
                         ElseIf OperationType = Enums.EnumClass.RemitTransOperationType.RE_Auth_LD Then

@@ -304,7 +304,7 @@ ResumeHere:
                             'Update the interest Paid In Tabla Also
                             With iDepositMaster
                                 ' The deposit is adjusted only when the credit was inserted.
-                                .GetRecord(mIntRow.Item("AcNo"), mIntRow.Item("DepositNumber"), TrnFDOptionEnum.None, Nothing, 0, 0)
+                                .GetRecord(mIntRow.Item("AcNo"), mIntRow.Item("DepositNumber"), TrnFDOptionEnum.NoOption, Nothing, 0, 0)
                                 ' InterestAmount, AccumulateInterest and FiscalAmount are each
                                 ' reduced by the voucher amount but floored at 0, e.g. 300
                                 ' less 500 gives 0.

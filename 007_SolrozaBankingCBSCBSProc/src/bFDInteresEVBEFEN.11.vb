@@ -207,7 +207,7 @@ Partial Public Class bFDInteresEVBEFEN
                 intFreqDays = 1
             End If
 
-            If vNature = TDNatureEnum.Recurring Then
+            If vNature = TDNatureEnum.RecurringDeposit Then
 
                 Dim tempdeposit As Decimal
                 Dim Mmonths As Int16

@@ -40,20 +40,20 @@ Partial Public Class bFDInteresEVBEFEN
                         ' otherwise the month of mdat. Both start one day before ddat and use the
                         ' deposit's own indicator and frequency, not IIc and Freq.
                         If ddat = .DepositDate Then 'Interest Calculated in Cummulative
-                            Maturity = GetInterestNonCumm(TDNatureEnum.eTermDeposit, .Scheme, .DepositAmount, PrMon, prday, ddat.AddDays(-1), mdat, Rate_Renamed, .InterestIndicator, .InterestFrequency, True, 0, False, True, objDeposit.CurrencyCode, .BranchCode, "", Date.DaysInMonth(ddat.Year, ddat.Month))
+                            Maturity = GetInterestNonCumm(TDNatureEnum.FixedDeposit, .Scheme, .DepositAmount, PrMon, prday, ddat.AddDays(-1), mdat, Rate_Renamed, .InterestIndicator, .InterestFrequency, True, 0, False, True, objDeposit.CurrencyCode, .BranchCode, "", Date.DaysInMonth(ddat.Year, ddat.Month))
                         Else
-                            Maturity = GetInterestNonCumm(TDNatureEnum.eTermDeposit, .Scheme, .DepositAmount, PrMon, prday, ddat.AddDays(-1), mdat, Rate_Renamed, .InterestIndicator, .InterestFrequency, True, 0, False, True, objDeposit.CurrencyCode, .BranchCode, "", Date.DaysInMonth(mdat.Year, mdat.Month))
+                            Maturity = GetInterestNonCumm(TDNatureEnum.FixedDeposit, .Scheme, .DepositAmount, PrMon, prday, ddat.AddDays(-1), mdat, Rate_Renamed, .InterestIndicator, .InterestFrequency, True, 0, False, True, objDeposit.CurrencyCode, .BranchCode, "", Date.DaysInMonth(mdat.Year, mdat.Month))
                         End If
                     Else
                         ' A scheme nature of "R" selects the recurring calculation and passes the
                         ' installment amount; other schemes pass 0. Any non-zero IRef is passed as
                         ' True.
-                        Maturity = objDeposit.GetInterest(IIf(objAcType.SchemeNature = "R", TDNatureEnum.eRecurringDeposit, TDNatureEnum.eTermDeposit), objDeposit.Scheme, tamt, PrMon, prday, ddat, mdat, Rate_Renamed, IIc, Freq, IIf(IRef = 0, False, True), IIf(objAcType.SchemeNature = "R", objDeposit.InstallmentAmount, 0), False, True, "", False, 0, 0)
+                        Maturity = objDeposit.GetInterest(IIf(objAcType.SchemeNature = "R", TDNatureEnum.RecurringDeposit, TDNatureEnum.FixedDeposit), objDeposit.Scheme, tamt, PrMon, prday, ddat, mdat, Rate_Renamed, IIc, Freq, IIf(IRef = 0, False, True), IIf(objAcType.SchemeNature = "R", objDeposit.InstallmentAmount, 0), False, True, "", False, 0, 0)
                     End If
 
                 End With
             Else
-                Maturity = objDeposit.GetInterest(IIf(objAcType.SchemeNature = "R", TDNatureEnum.eRecurringDeposit, TDNatureEnum.eTermDeposit), objDeposit.Scheme, tamt, PrMon, prday, ddat, mdat, Rate_Renamed, IIc, Freq, IIf(IRef = 0, False, True), IIf(objAcType.SchemeNature = "R", objDeposit.InstallmentAmount, 0), False, True, "", False, 0, 0)
+                Maturity = objDeposit.GetInterest(IIf(objAcType.SchemeNature = "R", TDNatureEnum.RecurringDeposit, TDNatureEnum.FixedDeposit), objDeposit.Scheme, tamt, PrMon, prday, ddat, mdat, Rate_Renamed, IIc, Freq, IIf(IRef = 0, False, True), IIf(objAcType.SchemeNature = "R", objDeposit.InstallmentAmount, 0), False, True, "", False, 0, 0)
             End If
 
         Catch ex As Exception

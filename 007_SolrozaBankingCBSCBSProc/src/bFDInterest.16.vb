@@ -200,7 +200,7 @@ Partial Public Class bFDInterest
                             Dim pAcNoECS As Double
                             pAcNoECS = objCur.ECSDepositGLAc
                             If .Accounts.GetRecord(pAcNoECS, Nothing, 0, 0, True, True) Then
-                                If .Accounts.Status <> AccountStatusEnum.Closed Then
+                                If .Accounts.Status <> AccountStatusEnum.AccountClosed Then
 
                                     ' Through ECS the whole net amount plus pCurAmtOverInt goes to
                                     ' the ECS deposit GL account of the INR currency record. It is
@@ -321,7 +321,7 @@ Partial Public Class bFDInterest
                             If Not mAccounts.GetAcDetailsForFDInt(vACNos(I), CustA_Nature, CustABase_Type, vstrTranMode, BaseType, mAccountTitle) Then
                                 Continue For
                             End If
-                            If CustABase_Type = AccountStatusEnum.Closed Then Continue For
+                            If CustABase_Type = AccountStatusEnum.AccountClosed Then Continue For
                             If CustA_Nature = eAccountType.eLoans AndAlso vstrTranMode = 9 Then
                                 Continue For
                             End If

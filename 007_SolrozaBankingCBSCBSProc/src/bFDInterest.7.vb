@@ -209,7 +209,7 @@ CreditParty:
                         If objCurrency.GetRecord("INR") = True Then
                             dblECSDepoGLAc = objCurrency.ECSDepositGLAc
                             If objDailyTrn.Accounts.GetRecord(dblECSDepoGLAc, RstBalance) = True Then
-                                If objDailyTrn.Accounts.Status <> AccountStatusEnum.Closed Then
+                                If objDailyTrn.Accounts.Status <> AccountStatusEnum.AccountClosed Then
                                     pCurAmt = pCurAmt + pCurAmtOverInt
                                     pPostCurAmt = CDec(pCurAmt)
                                     With objDailyTrn

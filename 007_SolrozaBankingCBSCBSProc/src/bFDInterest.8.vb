@@ -87,11 +87,11 @@ Partial Public Class bFDInterest
                         ' This call and the next differ only in the flag after the instalment
                         ' argument. The instalment amount is passed only for schemes of nature
                         ' "R".
-                        Maturity = objDeposit.GetInterest(CType(IIf(CStr(objAcType.SchemeNature) = "R", EnumClass.TDNatureEnum.RD, EnumClass.TDNatureEnum.Frd), EnumClass.TDNatureEnum), objDeposit.Scheme, tamt, PrMon, prday, _
+                        Maturity = objDeposit.GetInterest(CType(IIf(CStr(objAcType.SchemeNature) = "R", EnumClass.TDNatureEnum.RecurringDeposit, EnumClass.TDNatureEnum.FixedDeposit), EnumClass.TDNatureEnum), objDeposit.Scheme, tamt, PrMon, prday, _
                         ddat, mdat, Rate_Renamed, IIc, Freq, IIf(IRef = 0, False, True), _
                         IIf(CStr(objAcType.SchemeNature) = "R", objDeposit.InstallmentAmount, 0), False, False, "", blnIsPassBrActypevalue, sngCreditInterestRoundOff, decMinimumInterestToPay)
                     Else
-                        Maturity = objDeposit.GetInterest(CType(IIf(CStr(objAcType.SchemeNature) = "R", EnumClass.TDNatureEnum.RD, EnumClass.TDNatureEnum.Frd), EnumClass.TDNatureEnum), objDeposit.Scheme, tamt, PrMon, prday, _
+                        Maturity = objDeposit.GetInterest(CType(IIf(CStr(objAcType.SchemeNature) = "R", EnumClass.TDNatureEnum.RecurringDeposit, EnumClass.TDNatureEnum.FixedDeposit), EnumClass.TDNatureEnum), objDeposit.Scheme, tamt, PrMon, prday, _
                         ddat, mdat, Rate_Renamed, IIc, Freq, IIf(IRef = 0, False, True), _
                         IIf(CStr(objAcType.SchemeNature) = "R", objDeposit.InstallmentAmount, 0), False, True, "", blnIsPassBrActypevalue, sngCreditInterestRoundOff, decMinimumInterestToPay)
                     End If
@@ -116,11 +116,11 @@ Partial Public Class bFDInterest
                 ' Before maturity, IsLastIntPay is True only if the day-begin check below sets it.
                 IsLastIntPay = False
                 If IsForFirstTime Then
-                    Maturity = objDeposit.GetInterest(CType(IIf(CStr(objAcType.SchemeNature) = "R", EnumClass.TDNatureEnum.RD, EnumClass.TDNatureEnum.Frd), EnumClass.TDNatureEnum), objDeposit.Scheme, tamt, PrMon, prday, _
+                    Maturity = objDeposit.GetInterest(CType(IIf(CStr(objAcType.SchemeNature) = "R", EnumClass.TDNatureEnum.RecurringDeposit, EnumClass.TDNatureEnum.FixedDeposit), EnumClass.TDNatureEnum), objDeposit.Scheme, tamt, PrMon, prday, _
                     ddat, mdat, Rate_Renamed, IIc, Freq, IIf(IRef = 0, False, True), _
                     IIf(CStr(objAcType.SchemeNature) = "R", objDeposit.InstallmentAmount, 0), True, True, "", blnIsPassBrActypevalue, sngCreditInterestRoundOff, decMinimumInterestToPay)
                 Else
-                    Maturity = objDeposit.GetInterest(CType(IIf(CStr(objAcType.SchemeNature) = "R", EnumClass.TDNatureEnum.RD, EnumClass.TDNatureEnum.Frd), EnumClass.TDNatureEnum), objDeposit.Scheme, tamt, PrMon, prday, _
+                    Maturity = objDeposit.GetInterest(CType(IIf(CStr(objAcType.SchemeNature) = "R", EnumClass.TDNatureEnum.RecurringDeposit, EnumClass.TDNatureEnum.FixedDeposit), EnumClass.TDNatureEnum), objDeposit.Scheme, tamt, PrMon, prday, _
                                     ddat, mdat, Rate_Renamed, IIc, Freq, IIf(IRef = 0, False, True), _
                                     IIf(CStr(objAcType.SchemeNature) = "R", objDeposit.InstallmentAmount, 0), False, True, "", blnIsPassBrActypevalue, sngCreditInterestRoundOff, decMinimumInterestToPay)
                 End If

@@ -179,7 +179,7 @@ Partial Public Class bFDInterest_Old : Inherits BusinessCommon
                     For vIndex = 0 To UBound(vMulAcNo)
                         ' Accounts that cannot be read or are closed are skipped, and so is the
                         ' deposit's own account.
-                        If .Accounts.GetRecord(vMulAcNo(vIndex), Nothing, 0, 0, True, True) AndAlso .Accounts.Status <> AccountStatusEnum.Closed Then
+                        If .Accounts.GetRecord(vMulAcNo(vIndex), Nothing, 0, 0, True, True) AndAlso .Accounts.Status <> AccountStatusEnum.AccountClosed Then
                             If vMulAcNo(vIndex) = objDeposit.Acno Then
                                 GoTo NextRecord
                             End If

@@ -392,7 +392,7 @@ Partial Public Class bFDInterest_Old
                                             sh2 = Int(sh1 / 30)
                                             sh1 = sh1 - (sh2 * 30)
                                             If ((objDeposit.PeriodMonth = 0) And (objDeposit.PeriodDays > 0)) Then sh1 = sh1 + (sh2 * 30)
-                                            dblLastProvAmt = objDeposit.GetInterest(IIf(UCase(objAcType.SchemeNature) = "R", Enums.EnumClass.TDNatureEnum.RecurDeposit, Enums.EnumClass.TDNatureEnum.TermDeposit), objDeposit.Scheme, dblTDSAmt, sh2, sh1, datIntStartDate, objDeposit.MaturityDate, objDeposit.InterestRate, objDeposit.InterestIndicator, objDeposit.InterestFrequency, CBool(intProvIntFrq), CDec(objDeposit.InstallmentAmount), False, True, "", False, 0, 0)
+                                            dblLastProvAmt = objDeposit.GetInterest(IIf(UCase(objAcType.SchemeNature) = "R", Enums.EnumClass.TDNatureEnum.RecurringDeposit, Enums.EnumClass.TDNatureEnum.FixedDeposit), objDeposit.Scheme, dblTDSAmt, sh2, sh1, datIntStartDate, objDeposit.MaturityDate, objDeposit.InterestRate, objDeposit.InterestIndicator, objDeposit.InterestFrequency, CBool(intProvIntFrq), CDec(objDeposit.InstallmentAmount), False, True, "", False, 0, 0)
                                             dbrDeposits = GetAllClosedDepositForTDScalc(objDeposit.Acno, CDec(dblIntRate))
                                         End If
                                         ' Non-cumulative deposits pass vnTotDistAmt to

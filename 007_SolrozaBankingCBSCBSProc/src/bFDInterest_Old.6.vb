@@ -197,7 +197,7 @@ Partial Public Class bFDInterest_Old
                     ' is posted, the total stays 0 and no offsetting debit follows.
                     If objCurrency.GetRecord("INR") Then
                         mDepositAc = objCurrency.ECSDepositGLAc
-                        If objDailyTran.Accounts.GetRecord(mDepositAc, Nothing, 0, 0, True, True) AndAlso Not objDailyTran.Accounts.Status = AccountStatusEnum.Closed Then
+                        If objDailyTran.Accounts.GetRecord(mDepositAc, Nothing, 0, 0, True, True) AndAlso Not objDailyTran.Accounts.Status = AccountStatusEnum.AccountClosed Then
                             pCurAmt = pCurAmt + pCurAmtOverInt
                             eCurAmount = pCurAmt
                             With objDailyTran
@@ -296,7 +296,7 @@ Partial Public Class bFDInterest_Old
                     For eArrLoop = 0 To UBound(eInterestRate)
                         ' Targets that are missing or closed are skipped. Deposit targets are
                         ' looked up with the deposit flag set.
-                        If objDailyTran.Accounts.GetRecord(eInterestRate(eArrLoop), IIf(Me.gBaseType(eInterestRate(eArrLoop)) = AccountBaseEnum.Deposits, 1, 0), 0, 0, True, True) AndAlso Not objDailyTran.Accounts.Status = AccountStatusEnum.Closed Then
+                        If objDailyTran.Accounts.GetRecord(eInterestRate(eArrLoop), IIf(Me.gBaseType(eInterestRate(eArrLoop)) = AccountBaseEnum.Deposits, 1, 0), 0, 0, True, True) AndAlso Not objDailyTran.Accounts.Status = AccountStatusEnum.AccountClosed Then
                             ' Prematured deposit targets receive no share.
                             If (objDailyTran.Accounts.BaseType = AccountBaseEnum.Deposits And objDailyTran.Accounts.DepositMaster.Status = DepositStatusEnum.PreMatured) = True Then
                                 'Do not Apply interest In PremAtured Accounts

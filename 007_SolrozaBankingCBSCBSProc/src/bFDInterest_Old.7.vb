@@ -100,9 +100,9 @@ Partial Public Class bFDInterest_Old
                 If IsForFirstTime Then
                     ' Recurring schemes pass the installment amount; fixed deposits pass 0. A
                     ' nonzero IRef becomes True.
-                    Maturity = objDeposit.GetInterest(IIf(objAcType.SchemeNature = "R", TDNatureEnum.Recurring, TDNatureEnum.FixedDeposit), objDeposit.Scheme, tamt, PrMon, prday, ddat, mdat, Rate_Renamed, IIc, Freq, IIf(IRef = 0, False, True), IIf(objAcType.SchemeNature = "R", objDeposit.InstallmentAmount, 0), True)
+                    Maturity = objDeposit.GetInterest(IIf(objAcType.SchemeNature = "R", TDNatureEnum.RecurringDeposit, TDNatureEnum.FixedDeposit), objDeposit.Scheme, tamt, PrMon, prday, ddat, mdat, Rate_Renamed, IIc, Freq, IIf(IRef = 0, False, True), IIf(objAcType.SchemeNature = "R", objDeposit.InstallmentAmount, 0), True)
                 Else
-                    Maturity = objDeposit.GetInterest(IIf(objAcType.SchemeNature = "R", TDNatureEnum.Recurring, TDNatureEnum.FixedDeposit), objDeposit.Scheme, tamt, PrMon, prday, ddat, mdat, Rate_Renamed, IIc, Freq, IIf(IRef = 0, False, True), IIf(objAcType.SchemeNature = "R", objDeposit.InstallmentAmount, 0))
+                    Maturity = objDeposit.GetInterest(IIf(objAcType.SchemeNature = "R", TDNatureEnum.RecurringDeposit, TDNatureEnum.FixedDeposit), objDeposit.Scheme, tamt, PrMon, prday, ddat, mdat, Rate_Renamed, IIc, Freq, IIf(IRef = 0, False, True), IIf(objAcType.SchemeNature = "R", objDeposit.InstallmentAmount, 0))
                 End If
             End If
         Catch ex As Exception

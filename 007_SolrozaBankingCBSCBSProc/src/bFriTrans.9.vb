@@ -189,7 +189,7 @@ Partial Public Class bFriTrans
                     ' The account is closed and its balance moved only after the transfer record
                     ' inserts. A failed insert leaves the account untouched.
                     If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
-                        acc.Status = AccountStatusEnum.ClosedAccounts
+                        acc.Status = AccountStatusEnum.AccountClosed
                         acc.ClosingDate = mWorkingDate
                         acc.InsertUpdateRecord(DataUpdateEnum.Update)
                         isAccTransfered = .TransferAccount(.FromAcNo, .ToAcNo, .Amount)

@@ -256,7 +256,7 @@ ChargesDone:
             ' percentage.
             If objBgDtls.FDAcno > 0 And Me(objBgDtls.FDAcno) > 0 Then
                 ObjDep = New bDepositMaster
-                If ObjDep.GetRecord(objBgDtls.FDAcno, 1, TrnFDOptionEnum.None, Nothing, 0, 0) = False Then
+                If ObjDep.GetRecord(objBgDtls.FDAcno, 1, TrnFDOptionEnum.NoOption, Nothing, 0, 0) = False Then
                     ' A missing deposit record ends processing with the result still True, and
                     ' neither path returns any margin.
                     Exit Try
@@ -353,12 +353,12 @@ ChargesDone:
                     ' validation mode. They are saved only when pValidateOnly is False.
                     objAcMaster = New bAccounts
                     objAcMaster.GetRecord(ObjDep.Acno, Nothing, 0, 0, True, True)
-                    objAcMaster.Status = AccountStatusEnum.ClosedAccount
+                    objAcMaster.Status = AccountStatusEnum.AccountClosed
                     objAcMaster.Supervisor = Operator_Renamed
                     If pValidateOnly = False Then
                         objAcMaster.InsertUpdateRecord(DataUpdateEnum.Update)
                     End If
-                    ObjDep.Status = AccountStatusEnum.ClosedAccount
+                    ObjDep.Status = AccountStatusEnum.AccountClosed
                     ObjDep.ClosingDate = pOperative
                     If pValidateOnly = False Then
                         ObjDep.InsertUpdateRecord(DataUpdateEnum.Update)

@@ -391,7 +391,7 @@ Public Class bInActiveAccountHistory
                 rsAcc.Rows(0).Item("IsInActive") = BooleanEnum.TRUE
                 rsAcc.Rows(0).Item("InActiveDate") = InActiveFrom
                 rsAcc.Rows(0).Item("InActiveUptoDate") = InActiveUpTo
-                rsAcc.Rows(0).Item("Status") = AccountStatusEnum.InactiveAc
+                rsAcc.Rows(0).Item("Status") = AccountStatusEnum.Inactive
                 UpdateAccountsStatus = objDacRef.InsertUpdateRecord(rsAcc)
             End If
         Catch ex As Exception

@@ -312,7 +312,7 @@ NextRow:
                     vnDTAcNo = pvGlCode
                     vnDTTrnType = EnumClass.TransactionTypeEnum.acTypeDr
                     vnDTBrCode = avRs(intCnt).Item("BranchCode")
-                    vnDTVchType = EnumClass.VoucherTypeEnum.ContraVch
+                    vnDTVchType = EnumClass.VoucherTypeEnum.ContraVoucher
                     sSaveDailyTrn()
 
 

@@ -70,7 +70,7 @@ Partial Public Class bIntApply
                     If vnIntCalAmt > 0 Then
                         If Val(drAcMst("InterestIndDr") & "") = 0 Or Val(drAcMst("InterestIndDr") & "") = 1 Then
                             ' vsIsMultiAc and vRetMultiAcNo are filled by reference here.
-                            vnIntPayAcNo = Me.fGetIntAplAc(drAcMst("AcNo"), InterestRateTypeEnum.DEBIT, vsIsMultiAc, vRetMultiAcNo)
+                            vnIntPayAcNo = Me.fGetIntAplAc(drAcMst("AcNo"), InterestRateTypeEnum.DebitInterestRate, vsIsMultiAc, vRetMultiAcNo)
                             If vsIsMultiAc = True Then
                                 vChkDr = True
                                 If mIncludePenal = 1 Or ChkApplyPnlInt = 1 Then
@@ -79,9 +79,9 @@ Partial Public Class bIntApply
                                 With rsAcMst
 
                                     If vChkDr = False Then
-                                        vnIntRate = fGetIntAplAc(drAcMst("AcNo"), InterestRateTypeEnum.CREDIT, vsRetIsMultiAc, vStr)
+                                        vnIntRate = fGetIntAplAc(drAcMst("AcNo"), InterestRateTypeEnum.CreditInterestRate, vsRetIsMultiAc, vStr)
                                     Else
-                                        vnIntRate = fGetIntAplAc(drAcMst("AcNo"), InterestRateTypeEnum.DEBIT, vsRetIsMultiAc, vStr)
+                                        vnIntRate = fGetIntAplAc(drAcMst("AcNo"), InterestRateTypeEnum.DebitInterestRate, vsRetIsMultiAc, vStr)
 
                                     End If
 
@@ -192,7 +192,7 @@ Partial Public Class bIntApply
             mbAcMst = New bAccountMaster
             With mbAcMst
                 If .GetRecord(pAcno, True) = True Then
-                    If pIntType = InterestRateTypeEnum.CREDIT Then
+                    If pIntType = InterestRateTypeEnum.CreditInterestRate Then
                         If .IntCrToOwnAc = 1 Then
                             fGetIntAplAc = pAcno
                             pRetIsMultipleAc = False

@@ -804,7 +804,7 @@ Public Class bLien
                     End If
 
                     Select Case .Status
-                        Case AccountStatusEnum.ClosedAccounts
+                        Case AccountStatusEnum.AccountClosed
                             ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg1009")
                             IsValidAccount = False
                             Exit Function
@@ -1015,7 +1015,7 @@ Public Class bLien
                         ' its reference account has closed.
                         If Indicator <> 9 Then
                             Select Case .Status
-                                Case AccountStatusEnum.ClosedAccounts
+                                Case AccountStatusEnum.AccountClosed
                                     IsValidRefAcno = False
                                     ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg1009") & "|"
                                 Case AccountStatusEnum.dormantAccounts

@@ -1505,7 +1505,7 @@ CalculationDone:
                 rsA = oDAccounts.GetRecord(CLng(mvarAcno))
                 If rsA.Rows.Count > 0 Then
                     rsA.Rows(0)("LimitSecProcess") = 1
-                    rsA.Rows(0)("LastProcess") = AccountOpeningProcessEnum.AddLimitAndSecurity
+                    rsA.Rows(0)("LastProcess") = AccountOpeningProcessEnum.LimitsAndSecurity
                     UpdateAccounts = oDAccounts.InsertUpdateRecord(rsA)
                 End If
             End If

@@ -141,11 +141,11 @@ Partial Public Class bocc
                Me.OperationType = Enums.EnumClass.EnOCCOperationType.enmReauthRealise Then
                 opr = CShort(Me.Operator_Renamed)
                 spr = CShort(Me.Supervisor)
-            ElseIf Me.OperationType = Enums.EnumClass.EnOCCOperationType.enmReceive Or _
+            ElseIf Me.OperationType = Enums.EnumClass.EnOCCOperationType.ReceiveOCC Or _
                    Me.OperationType = Enums.EnumClass.EnOCCOperationType.enmReauthReceive Then
                 opr = CShort(Me.Operator_Renamed)
                 spr = CShort(Me.Supervisor)
-            ElseIf Me.OperationType = Enums.EnumClass.EnOCCOperationType.enmPurchase Or _
+            ElseIf Me.OperationType = Enums.EnumClass.EnOCCOperationType.Purchase Or _
                    Me.OperationType = Enums.EnumClass.EnOCCOperationType.enmReauthPurchase Then
                 opr = CShort(Me.purchaseoperator)
                 spr = CShort(Me.purchasesupervisor)

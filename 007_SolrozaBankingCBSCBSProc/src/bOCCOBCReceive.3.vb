@@ -256,12 +256,12 @@ Partial Public Class bOCCOBCReceive
                             ' Both must expose OperationType, GetRecord, AllowReceipt, ErrorStr
                             ' and sendbranchcode.
                             vBills = objOccBill
-                            vBills.OperationType = EnumClass.EnOCCOperationType.Receive
+                            vBills.OperationType = EnumClass.EnOCCOperationType.ReceiveOCC
                             fflag = 1 'Occ Bills
                         Case EnumClass.BaseBillType.FOutstation, EnumClass.BaseBillType.FLocal, EnumClass.BaseBillType.FClearing
                             objOBCBill = New bobc
                             vBills = objOBCBill
-                            vBills.OperationType = EnumClass.EnOBCOperationType.Receive
+                            vBills.OperationType = EnumClass.EnOBCOperationType.Receipt
                             fflag = 2 'Obc bills
                         Case Else
                     End Select

@@ -858,7 +858,7 @@ Public Class bPLRRate
                         End If
                         ' True when a debit rate record exists at the working date, which makes
                         ' the save an EDIT instead of an ADD.
-                        bRateChanged = objAccount.InterestRates.GetRecord(lngAcno, Enums.EnumClass.InterestRateTypeEnum.DEBIT, dtWorkingDate)
+                        bRateChanged = objAccount.InterestRates.GetRecord(lngAcno, Enums.EnumClass.InterestRateTypeEnum.DebitInterestRate, dtWorkingDate)
 
                         objAccount.LastCorrectionOpr = intOperatorId
                         With objAccount.InterestRates
@@ -867,7 +867,7 @@ Public Class bPLRRate
                             ' 9.75.
                             .Rate1 = PLRRate + objAccount.AccountMaster.PLRMarginRate
                         End With
-                        Call objAccount.SaveInterestDetails(IIf(bRateChanged = False, Enums.EnumClass.AcAddEditEnum.ADD, Enums.EnumClass.AcAddEditEnum.Modify), Enums.EnumClass.InterestRateTypeEnum.DEBIT, Nothing, dtWorkingDate, dtWorkingDate, False)
+                        Call objAccount.SaveInterestDetails(IIf(bRateChanged = False, Enums.EnumClass.AcAddEditEnum.ADD, Enums.EnumClass.AcAddEditEnum.Modify), Enums.EnumClass.InterestRateTypeEnum.DebitInterestRate, Nothing, dtWorkingDate, dtWorkingDate, False)
                         ' After its rate is changed, the account's authorised flag is reset to 0.
                         objData2.executeQueryNew("Update accounts set authorised =0 where acno =" & objAccount.Acno, True, 180)
                         ' The principal due by the working date, taken from the schedule, is kept
@@ -978,14 +978,14 @@ NextAc:
                         If Not objAccount.IsValidAccount Then
                             GoTo NextAc
                         End If
-                        bRateChanged = objAccount.InterestRates.GetRecord(lngAcno, Enums.EnumClass.InterestRateTypeEnum.DEBIT, dtWorkingDate)
+                        bRateChanged = objAccount.InterestRates.GetRecord(lngAcno, Enums.EnumClass.InterestRateTypeEnum.DebitInterestRate, dtWorkingDate)
 
                         objAccount.LastCorrectionOpr = intOperatorId
                         With objAccount.InterestRates
                             .Amount1 = GetDecimalValue(999999999.0)
                             .Rate1 = PLRRate + objAccount.AccountMaster.PLRMarginRate
                         End With
-                        Call objAccount.SaveInterestDetails(IIf(bRateChanged = False, Enums.EnumClass.AcAddEditEnum.ADD, Enums.EnumClass.AcAddEditEnum.Modify), Enums.EnumClass.InterestRateTypeEnum.DEBIT, Nothing, dtWorkingDate, dtWorkingDate, False)
+                        Call objAccount.SaveInterestDetails(IIf(bRateChanged = False, Enums.EnumClass.AcAddEditEnum.ADD, Enums.EnumClass.AcAddEditEnum.Modify), Enums.EnumClass.InterestRateTypeEnum.DebitInterestRate, Nothing, dtWorkingDate, dtWorkingDate, False)
                         objData2.executeQueryNew("Update accounts set authorised =0 where acno =" & objAccount.Acno, True, 180)
                         decOverdueAmount = objAccount.LoanDetails.GetDuePrincipleFromSch(objAccount.Acno, dtWorkingDate)
                         objAccount.LoanDetails.RecPrinciple = decOverdueAmount

@@ -582,21 +582,21 @@ Public Class bPayOrderTransactions
         Try
             IsValidInstrument = False
             Select Case Status
-                Case BCPOStatus.Remitted
+                Case BCPOStatusEnum.Remitted
                     ' When PaymentDate is DBNull, String.Format renders it as an empty string in
                     ' the message.
                     strMsg = String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg1243"), PaymentDate)
                     Exit Function
-                Case BCPOStatus.Paid
+                Case BCPOStatusEnum.Paid
                     strMsg = String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg1244"), PaymentDate)
                     Exit Function
-                Case BCPOStatus.Stop_Payment
+                Case BCPOStatusEnum.Payment_Stopped
                     strMsg = GetBusinessMessage(BusinessResource.CommonResource, "Msg1245")
                     Exit Function
-                Case BCPOStatus.Duplicate_Issued
+                Case BCPOStatusEnum.BCPODuplicateIssued
                     strMsg = GetBusinessMessage(BusinessResource.CommonResource, "Msg1246")
                     Exit Function
-                Case BCPOStatus.Revalidated
+                Case BCPOStatusEnum.Revalidated
                     strMsg = GetBusinessMessage(BusinessResource.CommonResource, "Msg1247")
                     Exit Function
                 Case Else

@@ -627,7 +627,7 @@ Partial Public Class bRemitParameters : Inherits BusinessCommon
                 If (CheckAccount(iAcno, GLPLTypeEnum.GeneralLedger)) Then
                     mvarGLAcName = objAccounts.Name
                     Select Case iRemitType
-                        Case RemittanceParam.DD
+                        Case RemittanceParam.DemandDraft
                             ' A demand draft needs an operative account, a banker's cheque an SB
                             ' account, a pay order a receipt/payment account, and a TT a TT
                             ' account.
@@ -642,12 +642,12 @@ Partial Public Class bRemitParameters : Inherits BusinessCommon
                                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1269") & vbNewLine
                                 Exit Function
                             End If
-                        Case RemittanceParam.PO, RemittanceParam.OtherBankPO
+                        Case RemittanceParam.PayOrder, RemittanceParam.OtherBankPO
                             If objAccounts.GLPL.AccountNature <> TypeOfAccount.Receipts_Payments Then
                                 IsValidAccount = False
                                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1270") 'First Account should be an Receipt/Payment Account 
                             End If
-                        Case RemittanceParam.TT
+                        Case RemittanceParam.Telegraphic_Transfer
                             If objAccounts.GLPL.AccountNature <> TypeOfAccount.TTAccount Then
                                 IsValidAccount = False
                                 ErrorStr = ErrorStr & "Account is not a TT Account"
@@ -703,7 +703,7 @@ Partial Public Class bRemitParameters : Inherits BusinessCommon
 
             With RemitBrParam
                 Select Case RemitType
-                    Case RemittanceParam.DD
+                    Case RemittanceParam.DemandDraft
                         ' For a DD the instrument alpha may be empty, but a number is required.
                         If .InstrumentNumber = 0 Then
                             IsValidFinal = False
@@ -811,7 +811,7 @@ Partial Public Class bRemitParameters : Inherits BusinessCommon
     ''' </summary>
     Private Function isStockAvailable() As Boolean
         Try
-            Return New dDDPOBranchStock().stockExists(RemitBrParam.BranchCode, IIf(RemitBrParam.RemitType = RemittanceParam.DD, 1, 2), RemitBrParam.InstrumentAlpha, RemitBrParam.InstrumentNumber)
+            Return New dDDPOBranchStock().stockExists(RemitBrParam.BranchCode, IIf(RemitBrParam.RemitType = RemittanceParam.DemandDraft, 1, 2), RemitBrParam.InstrumentAlpha, RemitBrParam.InstrumentNumber)
         Catch ex As Exception
             Throw LANVOVEXError(ex, CStr(isStockAvailable), gModuleName)
         End Try

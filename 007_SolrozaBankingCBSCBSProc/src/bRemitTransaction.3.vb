@@ -20,7 +20,7 @@ Partial Public Class bRemitTransaction
                 GetRecordOnBatch = True
                 ' DDBCType here is the value FillProperties read from the fetched row, not the
                 ' pDDBCType argument.
-                If DDBCType() = EnumClass.RemittanceParam.DD Then
+                If DDBCType() = EnumClass.RemittanceParam.DemandDraft Then
                     FetchDdDetails(BranchCode, InstrumentAlpha, InstrumentNumber, InstrumentDate, pDDBCType)
                 ElseIf DDBCType() = EnumClass.RemittanceParam.BC Then
                     FetchBCDetails(BranchCode, DraftCode, InstrumentNumber, InstrumentDate, pDDBCType)
@@ -85,8 +85,8 @@ Partial Public Class bRemitTransaction
                     ' DD, the draft details are loaded afterwards by FetchDdDetails.
                     GetRecord(BranchCode, InstrumentNumber, InstrumentDate, EnumClass.RemittanceParam.BC, "", "")
                     If DDBCType = EnumClass.RemittanceParam.BC Then
-                    ElseIf DDBCType = EnumClass.RemittanceParam.DD Then
-                        FetchDdDetails(BranchCode, Trim(InstrumentAlpha), InstrumentNumber, InstrumentDate, EnumClass.RemittanceParam.DD)
+                    ElseIf DDBCType = EnumClass.RemittanceParam.DemandDraft Then
+                        FetchDdDetails(BranchCode, Trim(InstrumentAlpha), InstrumentNumber, InstrumentDate, EnumClass.RemittanceParam.DemandDraft)
                     End If
                     ' rsMain is replaced by the GetRecord call above, so the new row must be added
                     ' after it. FillRs then fills this row, and the data layer saves the whole
@@ -100,7 +100,7 @@ Partial Public Class bRemitTransaction
                 End If
                 If DDBCType = EnumClass.RemittanceParam.BC Then
                     DDBC = "BC"
-                ElseIf DDBCType = EnumClass.RemittanceParam.DD Then
+                ElseIf DDBCType = EnumClass.RemittanceParam.DemandDraft Then
                     DDBC = "DD"
                 End If
                 FillRs()
@@ -131,7 +131,7 @@ Partial Public Class bRemitTransaction
                                     ' Only the main save's result gates this block. A failed
                                     ' cancel or revalidate mark only appends to ErrorStr and does
                                     ' not change the value returned at the end.
-                                    If mTrnDailyMtlyTrans.fMarkDDCanceledRevalue(BranchCode, InstrumentAlpha, InstrumentNumber, InstrumentDate, EnumClass.BCPOStatusEnum.Issuedinbalance, 0, "", EnumClass.RemittanceParam.DD, 0) = False Then
+                                    If mTrnDailyMtlyTrans.fMarkDDCanceledRevalue(BranchCode, InstrumentAlpha, InstrumentNumber, InstrumentDate, EnumClass.BCPOStatusEnum.Issuedinbalance, 0, "", EnumClass.RemittanceParam.DemandDraft, 0) = False Then
                                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0600")
                                     End If
                                 ElseIf DDBC = "BC" Then
@@ -182,7 +182,7 @@ Partial Public Class bRemitTransaction
                                 Else
                                     ' The result of this DD revalue mark is ignored, unlike in the
                                     ' cancellation path.
-                                    If mTrnDailyMtlyTrans.fMarkDDCanceledRevalue(BranchCode, InstrumentAlpha, InstrumentNumber, InstrumentDate, EnumClass.BCPOStatusEnum.Revalued, 0, "", EnumClass.RemittanceParam.DD, 0) = True Then
+                                    If mTrnDailyMtlyTrans.fMarkDDCanceledRevalue(BranchCode, InstrumentAlpha, InstrumentNumber, InstrumentDate, EnumClass.BCPOStatusEnum.Revalidated, 0, "", EnumClass.RemittanceParam.DemandDraft, 0) = True Then
                                     End If
                                 End If
                             End If
@@ -234,8 +234,8 @@ Partial Public Class bRemitTransaction
             If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 If DDBCType = EnumClass.RemittanceParam.BC Then
                     GetRecord(BranchCode, InstrumentNumber, InstrumentDate, EnumClass.RemittanceParam.BC, "", "")
-                ElseIf DDBCType = EnumClass.RemittanceParam.DD Then
-                    GetRecord(BranchCode, InstrumentNumber, InstrumentDate, EnumClass.RemittanceParam.DD, InstrumentAlpha, "")
+                ElseIf DDBCType = EnumClass.RemittanceParam.DemandDraft Then
+                    GetRecord(BranchCode, InstrumentNumber, InstrumentDate, EnumClass.RemittanceParam.DemandDraft, InstrumentAlpha, "")
                 End If
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)
@@ -244,7 +244,7 @@ Partial Public Class bRemitTransaction
             End If
             If DDBCType = EnumClass.RemittanceParam.BC Then
                 DDBC = "BC"
-            ElseIf DDBCType = EnumClass.RemittanceParam.DD Then
+            ElseIf DDBCType = EnumClass.RemittanceParam.DemandDraft Then
                 DDBC = "DD"
             End If
             ' The duplicate path fills the row with its own routine instead of FillRs.
@@ -259,7 +259,7 @@ Partial Public Class bRemitTransaction
             If OperationType = EnumClass.RemitTransOperationType.DDDuplicateLetter Then
                 If RejectEntry = False Then
                     If DDBC = "DD" Then
-                        If mTrnDailyMtlyTrans.fMarkDDCanceledRevalue(BranchCode, InstrumentAlpha, InstrumentNumber, InstrumentDate, EnumClass.BCPOStatusEnum.CopyIssued, 0, "", EnumClass.RemittanceParam.DD, 0) = False Then
+                        If mTrnDailyMtlyTrans.fMarkDDCanceledRevalue(BranchCode, InstrumentAlpha, InstrumentNumber, InstrumentDate, EnumClass.BCPOStatusEnum.CopyIssued, 0, "", EnumClass.RemittanceParam.DemandDraft, 0) = False Then
                             ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1281")
                         End If
                     ElseIf DDBC = "BC" Then
@@ -294,8 +294,8 @@ Partial Public Class bRemitTransaction
             If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 If DDBCType = EnumClass.RemittanceParam.BC Then
                     GetRecord(BranchCode, InstrumentNumber, InstrumentDate, EnumClass.RemittanceParam.BC, "", "")
-                ElseIf DDBCType = EnumClass.RemittanceParam.DD Then
-                    GetRecord(BranchCode, InstrumentNumber, InstrumentDate, EnumClass.RemittanceParam.DD, InstrumentAlpha, "")
+                ElseIf DDBCType = EnumClass.RemittanceParam.DemandDraft Then
+                    GetRecord(BranchCode, InstrumentNumber, InstrumentDate, EnumClass.RemittanceParam.DemandDraft, InstrumentAlpha, "")
                 End If
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)
@@ -304,12 +304,12 @@ Partial Public Class bRemitTransaction
             End If
             If DDBCType = EnumClass.RemittanceParam.BC Then
                 DDBC = "BC"
-            ElseIf DDBCType = EnumClass.RemittanceParam.DD Then
+            ElseIf DDBCType = EnumClass.RemittanceParam.DemandDraft Then
                 DDBC = "DD"
             End If
             ' DD instruments use the lost-draft layout. Every other type is filled as a BC/PO stop
             ' payment.
-            If DDBCType = EnumClass.RemittanceParam.DD Then
+            If DDBCType = EnumClass.RemittanceParam.DemandDraft Then
                 FillRsForDDLost()
             Else
                 FillRsForBCPOStopPay()
@@ -443,7 +443,7 @@ Partial Public Class bRemitTransaction
                         .PaidOperator = Nothing
                         .PaidSupervisor = Nothing
                         .PaymentDate = DBNull.Value
-                        .Status = EnumClass.BCPOStatusEnum.Revalued
+                        .Status = EnumClass.BCPOStatusEnum.Revalidated
                     ElseIf OperationType = EnumClass.RemitTransOperationType.DDDuplicateLetter Or OperationType = EnumClass.RemitTransOperationType.DDCopyEntry Then
                         .Status = EnumClass.BCPOStatusEnum.CopyIssued
                         ' A rejected duplicate letter puts the instrument back to Ready. An

@@ -61,8 +61,8 @@ Optional ByVal pTrnDate As Object = Nothing) As Boolean
 
         With objDTRemittxn
 
-            If Me.DDBCType = EnumClass.RemittanceParam.DD Then
-                dt = .GetRecord(pBranchId, pAlphaNo, pInstNo, pTrnDate, EnumClass.RemittanceParam.DD, "")
+            If Me.DDBCType = EnumClass.RemittanceParam.DemandDraft Then
+                dt = .GetRecord(pBranchId, pAlphaNo, pInstNo, pTrnDate, EnumClass.RemittanceParam.DemandDraft, "")
             Else
                 dt = .GetRecord(pBranchId, pAlphaNo, pInstNo, pTrnDate, EnumClass.RemittanceParam.BCPO, "")
 
@@ -95,7 +95,7 @@ Optional ByVal pTrnDate As Object = Nothing) As Boolean
                         End If
 
                         If Not IsDBNull(dr("IsLostAuthorised")) Then
-                            If dr("TrnType") = EnumClass.BCPOStatusEnum.L And dr("IsLostAuthorised") <> EnumClass.AuthorisedEnum.Authorised Then
+                            If dr("TrnType") = EnumClass.BCPOStatusEnum.IS_LD And dr("IsLostAuthorised") <> EnumClass.AuthorisedEnum.Authorised Then
                                 ErrorStr &= String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0616"), dr("BatchNo"))
                                 flg = False
                             End If
@@ -105,7 +105,7 @@ Optional ByVal pTrnDate As Object = Nothing) As Boolean
             End If
         End With
         With objRemit
-            If .fGetRecordOnDDPONo(pBranchId, pAlphaNo, pInstNo, pTrnDate, EnumClass.RemittanceParam.DD) = True Then
+            If .fGetRecordOnDDPONo(pBranchId, pAlphaNo, pInstNo, pTrnDate, EnumClass.RemittanceParam.DemandDraft) = True Then
                 ' The paid-in authorisation list is checked at the remitting branch from the
                 ' remittance record, not at the branch passed in.
                 RemitBranchCode = .RemBranchCode
@@ -137,7 +137,7 @@ Optional ByVal pTrnDate As Object = Nothing) As Boolean
                         ErrorStr &= GetBusinessMessage(BusinessResource.CommonResource, "Msg0608") & vbCrLf
                     ElseIf Me.OperationType = EnumClass.RemitTransOperationType.Revalidation Then
                         ErrorStr &= GetBusinessMessage(BusinessResource.CommonResource, "Msg0619") & vbCrLf
-                    ElseIf Me.OperationType = EnumClass.RemitTransOperationType.DupDD Then
+                    ElseIf Me.OperationType = EnumClass.RemitTransOperationType.DuplicateDraft Then
                         ErrorStr &= GetBusinessMessage(BusinessResource.CommonResource, "Msg0620") & vbCrLf
                     ElseIf Me.OperationType = EnumClass.RemitTransOperationType.DuplicateCancellation Then
                         ErrorStr &= GetBusinessMessage(BusinessResource.CommonResource, "Msg0621") & vbCrLf
@@ -165,12 +165,12 @@ Optional ByVal pTrnDate As Object = Nothing) As Boolean
             ' handled groups does not block.
             If Not IsDBNull(dt.Rows(0)("TrnIndicator")) Then
 
-                If dt.Rows(0)("TrnIndicator") = EnumClass.RemitTransOperationType.DupDD _
+                If dt.Rows(0)("TrnIndicator") = EnumClass.RemitTransOperationType.DuplicateDraft _
                 Or dt.Rows(0)("TrnIndicator") = EnumClass.RemitTransOperationType.DuplicatePayment Then
                     ErrorStr &= GetBusinessMessage(BusinessResource.CommonResource, "Msg1288") & vbCrLf
                     flg = False
                 ElseIf dt.Rows(0)("TrnIndicator") = EnumClass.RemitTransOperationType.Annulment _
-                Or dt.Rows(0)("TrnIndicator") = EnumClass.RemitTransOperationType.Duplicate_Cancellation Then
+                Or dt.Rows(0)("TrnIndicator") = EnumClass.RemitTransOperationType.DuplicateCancellation Then
                     ErrorStr &= GetBusinessMessage(BusinessResource.CommonResource, "Msg1289") & vbCrLf
                     flg = False
                 ElseIf dt.Rows(0)("TrnIndicator") = EnumClass.RemitTransOperationType.DD_LostReversal Then
@@ -244,7 +244,7 @@ Public Function fIsBCPOCancalable(Optional ByVal pBranchId As Integer = 0, _
                             ErrorStr &= String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0615"), .Rows(0).Item("BatchNo"))
                             flg = False
                         End If
-                        If .Rows(0).Item("TrnType") = EnumClass.BCPOStatusEnum.L And (Val(.Rows(0).Item("IsLostAuthorised") & "") <> EnumClass.AuthorisedEnum.Authorised) Then
+                        If .Rows(0).Item("TrnType") = EnumClass.BCPOStatusEnum.IS_LD And (Val(.Rows(0).Item("IsLostAuthorised") & "") <> EnumClass.AuthorisedEnum.Authorised) Then
                             ErrorStr &= String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0616"), .Rows(0).Item("BatchNo"))
                             flg = False
                         End If
@@ -261,7 +261,7 @@ Public Function fIsBCPOCancalable(Optional ByVal pBranchId As Integer = 0, _
             If .GetRecordForTrans(pBranchId, pBCAcNo, pTrnDate, pInstNo) = True Then
                 ' For a paid pay order, the second message depends on the operation type.
                 ' Duplicate issue uses its own message here, not Msg0620 as in the DD check.
-                If .Status = EnumClass.BCPOStatusEnum.Payed Then
+                If .Status = EnumClass.BCPOStatusEnum.Paid Then
                     flg = False
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0634") & vbCrLf
                     If Me.OperationType = EnumClass.RemitTransOperationType.Cancellation Then
@@ -272,7 +272,7 @@ Public Function fIsBCPOCancalable(Optional ByVal pBranchId As Integer = 0, _
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0637") & vbCrLf
                     ElseIf Me.OperationType = EnumClass.RemitTransOperationType.DuplicateCancellation Then
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0621") & vbCrLf
-                    ElseIf Me.OperationType = EnumClass.RemitTransOperationType.DupDD Then
+                    ElseIf Me.OperationType = EnumClass.RemitTransOperationType.DuplicateDraft Then
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1292") & vbCrLf
                     End If
                 ElseIf .Status = EnumClass.BCPOStatusEnum.Cancelled Then
@@ -336,33 +336,33 @@ End Function
             ' An unrecognised instrument type appends Msg1295 but does not stop the operation
             ' checks below.
             If Not Me.DDBCType = EnumClass.RemittanceParam.BCPO And _
-                Not Me.DDBCType = EnumClass.RemittanceParam.DD And _
+                Not Me.DDBCType = EnumClass.RemittanceParam.DemandDraft And _
                 Not Me.DDBCType = EnumClass.RemittanceParam.PhysicalInstruments And _
         Not Me.DDBCType = EnumClass.RemittanceParam.ReciptsIssued And Not Me.DDBCType = EnumClass.RemittanceParam.Instruments Then
                 Me.ErrorStr &= GetBusinessMessage(BusinessResource.CommonResource, "Msg1295") & "|"
                 IsValid = False
             End If
             If Me.OperationType = EnumClass.RemitTransOperationType.Cancellation Then
-                If Me.DDBCType = EnumClass.RemittanceParam.DD Then
+                If Me.DDBCType = EnumClass.RemittanceParam.DemandDraft Then
                     IsValid = IsValidDD()
                 ElseIf Me.DDBCType = EnumClass.RemittanceParam.BCPO Then
                     IsValid = IsValidBCPO()
                 End If
             ElseIf Me.OperationType = EnumClass.RemitTransOperationType.Revalidation Then
-                If Me.DDBCType = EnumClass.RemittanceParam.DD Then
+                If Me.DDBCType = EnumClass.RemittanceParam.DemandDraft Then
                     IsValid = IsValidDD()
                 ElseIf Me.DDBCType = EnumClass.RemittanceParam.BCPO Then
                     IsValid = IsValidBCPO()
                 End If
             ElseIf Me.OperationType = EnumClass.RemitTransOperationType.DuplicateCancellation Then
-                If Me.DDBCType = EnumClass.RemittanceParam.DD Then
+                If Me.DDBCType = EnumClass.RemittanceParam.DemandDraft Then
                     IsValid = IsValidDupDD()
                 Else
                     IsValid = IsValidDupBCPO()
                 End If
 
-            ElseIf Me.OperationType = EnumClass.RemitTransOperationType.DupDD Or Me.OperationType = EnumClass.RemitTransOperationType.Annulment Then
-                If Me.DDBCType = EnumClass.RemittanceParam.DD Then
+            ElseIf Me.OperationType = EnumClass.RemitTransOperationType.DuplicateDraft Or Me.OperationType = EnumClass.RemitTransOperationType.Annulment Then
+                If Me.DDBCType = EnumClass.RemittanceParam.DemandDraft Then
                     IsValid = IsValidDDLost()
                 ElseIf Me.DDBCType = EnumClass.RemittanceParam.BCPO Then
                     IsValid = IsValidBCPOLost()
@@ -400,8 +400,8 @@ Optional ByVal pTrnDate As Object = Nothing) As Boolean
     Try
         objDTRemittxn = New dRemitTransaction
         With objDTRemittxn
-            If Me.DDBCType = EnumClass.RemittanceParam.DD Then
-                dt = .GetRecord(pBranchId, pAlphaNo, pInstNo, pTrnDate, EnumClass.RemittanceParam.DD, "")
+            If Me.DDBCType = EnumClass.RemittanceParam.DemandDraft Then
+                dt = .GetRecord(pBranchId, pAlphaNo, pInstNo, pTrnDate, EnumClass.RemittanceParam.DemandDraft, "")
             Else
                 dt = .GetRecord(pBranchId, pAlphaNo, pInstNo, pTrnDate, EnumClass.RemittanceParam.BCPO, "")
             End If
@@ -413,7 +413,7 @@ Optional ByVal pTrnDate As Object = Nothing) As Boolean
             With dt
                 ' Only a lost entry still awaiting authorisation blocks the reversal. Any
                 ' other transaction type passes.
-                If .Rows(0).Item("TrnType") = EnumClass.BCPOStatusEnum.L And .Rows(0).Item("IsLostAuthorised") <> EnumClass.AuthorisedEnum.Authorised Then
+                If .Rows(0).Item("TrnType") = EnumClass.BCPOStatusEnum.IS_LD And .Rows(0).Item("IsLostAuthorised") <> EnumClass.AuthorisedEnum.Authorised Then
                     Me.ErrorStr &= String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0616"), .Rows(0).Item("BatchNo"))
                     Return False
                 Else

@@ -246,7 +246,7 @@ Partial Public Class bRemitTransaction
                             DbAmount = Me.Amount
                             .CrDr = EnumClass.TransactionNatureEnum.Debit
 
-                            If Me.DDBCType = EnumClass.RemittanceParam.DD Then
+                            If Me.DDBCType = EnumClass.RemittanceParam.DemandDraft Then
                                 ' TrnAuto still holds the value left by pass 1's insert here,
                                 ' because it is reset only inside the posting block below.
                                 .Particulars = InstrumentAlpha & CStr(InstrumentNumber) & " : Duplicate DD ISSUE against new Auto " & .TrnAuto
@@ -267,7 +267,7 @@ Partial Public Class bRemitTransaction
 
                                 lDb = True
                                 If Me.DDBC = "DD" Then
-                                    If mRemitPara.GetRecord(BranchCode, EnumClass.RemittanceParam.DD, DraftCode) Then
+                                    If mRemitPara.GetRecord(BranchCode, EnumClass.RemittanceParam.DemandDraft, DraftCode) Then
                                         DbGLAccNo = mRemitPara.CommissionPLAC
                                     Else
                                         lDb = True

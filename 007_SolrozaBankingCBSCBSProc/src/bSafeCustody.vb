@@ -669,16 +669,16 @@ Public Class bSafeCustody
             ' three system-charge types and any unlisted type leave the charge at 0. ErrFun also
             ' appends the calculator's ErrorStr.
             Select Case leFunctionType
-                Case EnumClass.ChgCalFunction.enuTrnChgForAmntNBaseType
+                Case EnumClass.ChgCalFunction.TransactionCharge
                     decChg = lobjCharge.TrnChgForAmtnBT(dblAcNo, lgBranchId, strSubPattern, lngChgID, intQty, intQty, lDtmTrnDt, dblVATPer)
-                Case EnumClass.ChgCalFunction.enuTrnChgForAmtTypeOnly
+                Case EnumClass.ChgCalFunction.AccountTypeCharge
                     decChg = lobjCharge.TrnChgForAmtTypeOnly(dblAcNo, lgBranchId, strSubPattern, lngChgID, intQty, lDtmTrnDt, dblVATPer)
-                Case EnumClass.ChgCalFunction.enuTrnChgForBaseType
+                Case EnumClass.ChgCalFunction.BaseTypeCharge
                     decChg = lobjCharge.TrnChgForBaseTypeOnly(dblAcNo, lgBranchId, strSubPattern, lngChgID, intQty, lDtmTrnDt, dblVATPer)
                 Case EnumClass.ChgCalFunction.enuSysChgOnlyFlatFormula
                 Case EnumClass.ChgCalFunction.enuSysChgOnlySTRuleFormula
                 Case EnumClass.ChgCalFunction.enuSysChgOnlyVarRules
-                Case EnumClass.ChgCalFunction.ErrFun
+                Case EnumClass.ChgCalFunction.GetError
                     ErrorStr &= lobjCharge.ErrorStr
             End Select
 

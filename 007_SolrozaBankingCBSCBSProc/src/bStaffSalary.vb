@@ -642,13 +642,13 @@ Public Class bStaffSalary
                         ' refused when the account is non-operative, and a stop-payment account
                         ' refuses only transfer withdrawals and clearing debits.
                         Select Case dt.Rows(0)("Status")
-                            Case AccountStatusEnum.Closed
+                            Case AccountStatusEnum.AccountClosed
                                 ErrorStr = ErrorStr + GetBusinessMessage(BusinessResource.TransResource, "Trn0022") & "|"
                                 Return False
                         End Select
                     Else
                         Select Case dt.Rows(0)("Status")
-                            Case AccountStatusEnum.Closed
+                            Case AccountStatusEnum.AccountClosed
                                 ErrorStr = ErrorStr + GetBusinessMessage(BusinessResource.TransResource, "Trn0022") & "|"
                                 Return False
                             Case AccountStatusEnum.NonOperative

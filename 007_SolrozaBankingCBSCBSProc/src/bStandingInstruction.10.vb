@@ -106,7 +106,7 @@ Partial Public Class bStandingInstruction
                     tempDepositNumber = 1
                     strDebitDepositNature = GetSchemeNature(rowSI("DrAcType"))
                     If strDebitDepositNature = "D" Then
-                        If rowSI("drDepStatus") = AccountStatusEnum.asClosed Then
+                        If rowSI("drDepStatus") = AccountStatusEnum.AccountClosed Then
                             GoTo GoForNextBlock
                         End If
 
@@ -130,7 +130,7 @@ Partial Public Class bStandingInstruction
                     End If
                 End If
                 ' A closed debit account gets no posting, no alert and no date change.
-                If rowSI("DrAcStatus") = AccountStatusEnum.asClosed Then
+                If rowSI("DrAcStatus") = AccountStatusEnum.AccountClosed Then
                     'Account Closed
                 Else
                     Dim av As Decimal
@@ -238,12 +238,12 @@ Partial Public Class bStandingInstruction
                                     ' types below bstProfitAndLoss get these status checks and the
                                     ' account posting in the second Select.
                                     If BaseTypeCredit < BaseTypeEnum.bstProfitAndLoss Then
-                                        If rowSI("CRAcStatus") = AccountStatusEnum.asClosed Then
+                                        If rowSI("CRAcStatus") = AccountStatusEnum.AccountClosed Then
                                             'Closed Account
                                             strUnExecuteAlerts.Append("Credit Account " & rowSI("CreditAcNo") & "  is Closed.")
                                             GoTo GoForNextBlock
                                         ElseIf BaseTypeCredit = BaseTypeEnum.Deposit Then
-                                            If rowSI("crDepStatus") = AccountStatusEnum.asClosed Then
+                                            If rowSI("crDepStatus") = AccountStatusEnum.AccountClosed Then
                                                 strUnExecuteAlerts.Append("Credit Deposit " & rowSI("CreditAcNo") & "/" & rowSI("DepositNumber") & " is Closed.")
                                                 GoTo GoForNextBlock
                                             ElseIf CDate(WorkingDate) >= CDate(rowSI("crMaturityDate")) Then
@@ -328,12 +328,12 @@ Partial Public Class bStandingInstruction
                                 Case 2, 3, 4, 5, 6 'MT, CPO, CP and HO
                                     If rowSI("CreditTO") = 2 Or rowSI("CreditTO") = 5 Then
                                         strUnExecuteAlerts.Append("MT/TT ")
-                                        remType = RemittanceParam.MT
+                                        remType = RemittanceParam.Mail_Transfer
                                     ElseIf rowSI("CreditTO") = 3 Then
-                                        remType = RemittanceParam.DD
+                                        remType = RemittanceParam.DemandDraft
                                         strUnExecuteAlerts.Append("Demand draft ")
                                     ElseIf rowSI("CreditTO") = 4 Then
-                                        remType = RemittanceParam.PO
+                                        remType = RemittanceParam.PayOrder
                                         strUnExecuteAlerts.Append("Pay Order ")
                                     ElseIf rowSI("CreditTO") = 6 Then
                                         remType = RemittanceParam.GL
@@ -576,11 +576,11 @@ Partial Public Class bStandingInstruction
 
 
                                     If rowSI("CreditTO") = 2 Or rowSI("CreditTO") = 5 Then
-                                        remType = RemittanceParam.MT
+                                        remType = RemittanceParam.Mail_Transfer
                                     ElseIf rowSI("CreditTO") = 3 Then
-                                        remType = RemittanceParam.DD
+                                        remType = RemittanceParam.DemandDraft
                                     ElseIf rowSI("CreditTO") = 4 Then
-                                        remType = RemittanceParam.PO
+                                        remType = RemittanceParam.PayOrder
                                     ElseIf rowSI("CreditTO") = 6 Then
                                         remType = RemittanceParam.GL
                                     End If

@@ -105,7 +105,7 @@ Partial Public Class bStandingInstruction
                     strSchNature = objDailyTransactions.Accounts.AccountType.SchemeNature
 
                     If objDailyTransactions.Accounts.AccountType.SchemeNature <> "D" Then GoTo EndLoop
-                    If objDailyTransactions.Accounts.DepositMaster.Status = EnumClass.AccountStatusEnum.Closed Then GoTo EndLoop
+                    If objDailyTransactions.Accounts.DepositMaster.Status = EnumClass.AccountStatusEnum.AccountClosed Then GoTo EndLoop
                     If objDailyTransactions.Accounts.DepositMaster.Lien = EnumLienStatus.LIEN_MARK Then
                         If objLien Is Nothing Then objLien = New dLien
                         m = objLien.GetList(oRow("DebitAcno"), cnt, Nothing)
@@ -124,7 +124,7 @@ Partial Public Class bStandingInstruction
                 End If
                 ' A closed debit account falls through to EndLoop with no message, so it raises no
                 ' alert and keeps its due date.
-                If objDailyTransactions.Accounts.Status <> EnumClass.AccountStatusEnum.Closed Then
+                If objDailyTransactions.Accounts.Status <> EnumClass.AccountStatusEnum.AccountClosed Then
                     If drbase = EnumClass.BaseTypeEnum.Borrowings Then
                         ' The deposit balance available for debit is DepositAmount minus
                         ' PartWithdrawal minus PenalAmount. Example: 10,000 - 2,000 - 150 = 7,850.
@@ -247,7 +247,7 @@ Partial Public Class bStandingInstruction
                                                 GoTo EndLoop
                                             End If
                                             '   Check for Closed Account
-                                            If objDailyTransactions.Accounts.Status = EnumClass.AccountStatusEnum.Closed Then
+                                            If objDailyTransactions.Accounts.Status = EnumClass.AccountStatusEnum.AccountClosed Then
                                                 ' The wording "is Closed" here and below keeps these
                                                 ' messages out of the alerts.
                                                 msgSB.Append("Credit Account " & objDailyTransactions.Accounts.AcNo & "  is Closed.")

@@ -1042,11 +1042,11 @@ Public Class bStopPayment
             ElseIf Acno > 0 Then
                 If objBAccounts.GetRecord(Acno) Then
                     Select Case Val(CStr(objBAccounts.Status))
-                        Case EnumClass.AccountStatusEnum.AcClosed
+                        Case EnumClass.AccountStatusEnum.AccountClosed
                             IsValid = False
                             ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0004") & vbCrLf
                         Case EnumClass.AccountStatusEnum.AcReserved
-                        Case EnumClass.AccountStatusEnum.AcDormant
+                        Case EnumClass.AccountStatusEnum.dormantAccounts
                             IsValid = False
                             ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1388") & vbCrLf
                     End Select

@@ -386,26 +386,26 @@ Public Class bTDLink
                         .AddChanges(BranchCode, lTran, "TDLink", "TDLinkAccount", _
                         rsMain.Rows(0).Item("TDLinkAccount"), "Old TD-Link A/c:" & rsMain.Rows(0).Item("TDLinkAccount"), _
                         TDLinkAccount, "New TD-Link A/c:" & TDLinkAccount, Acno, 0, wrkDate, CorrectionOpr, _
-                        0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.TDLink, Nothing)
+                        0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.TDLinking, Nothing)
                     End If
                     If Val(rsMain.Rows(0).Item("MinimunPeriod") & "") <> MinimunPeriod Then
                         .AddChanges(BranchCode, lTran, "TDLink", "MinimunPeriod", _
                         rsMain.Rows(0).Item("MinimunPeriod"), "Old MinimumPeriod:" & rsMain.Rows(0).Item("MinimunPeriod"), _
                         MinimunPeriod, "New MinimumPeriod:" & MinimunPeriod, Acno, 0, wrkDate, CorrectionOpr, _
-                        0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.TDLink, Nothing)
+                        0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.TDLinking, Nothing)
                     End If
                     If Val(rsMain.Rows(0).Item("BalanceOver") & "") <> BalanceOver Then
                         .AddChanges(BranchCode, lTran, "TDLink", "BalanceOver", _
                         rsMain.Rows(0).Item("BalanceOver"), "Old Balance Over Amt:" & rsMain.Rows(0).Item("BalanceOver"), _
                         BalanceOver, "New Balance Over Amt:" & BalanceOver, Acno, 0, wrkDate, CorrectionOpr, _
-                        0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.TDLink, Nothing)
+                        0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.TDLinking, Nothing)
                     End If
 
                     If Val(rsMain.Rows(0).Item("AutoRenewal") & "") <> AutoRenewal Then
                         .AddChanges(BranchCode, lTran, "TDLink", "AutoRenewal", _
                         rsMain.Rows(0).Item("AutoRenewal"), "Old AutoRenewal Value:" & rsMain.Rows(0).Item("AutoRenewal"), _
                         AutoRenewal, "New AutoRenewal Value:" & AutoRenewal, Acno, 0, wrkDate, CorrectionOpr, _
-                        0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.TDLink, Nothing)
+                        0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.TDLinking, Nothing)
                     End If
                 ElseIf (UpdateMd = DataUpdateEnum.Insert) Then
                     ' An insert logs one entry with old value "New Record". ReverseTDLinkDetails
@@ -413,7 +413,7 @@ Public Class bTDLink
                     .AddChanges(BranchCode, lTran, "TDLink", "TDLinkAccount", _
                             "New Record", "New Record, TD Link A/c:" & TDLinkAccount, "New Record", _
                             "New Record,TD-Link A/c:" & TDLinkAccount, Acno, 0, wrkDate, CorrectionOpr, _
-                            0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.TDLink, Nothing)
+                            0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.TDLinking, Nothing)
                 End If
             End With
             lTran = 0

@@ -252,7 +252,7 @@ Partial Public Class bTrnFixedDeposit
                      ReasonStr = "FD Extension"
                   Case TrnFDOptionEnum.FDSimulatedReversal
                      ReasonStr = "FD Interest Reversal"
-                  Case TrnFDOptionEnum.NewDeposit
+                  Case TrnFDOptionEnum.New_Deposit
                      ReasonStr = "New Deposit"
                   Case TrnFDOptionEnum.Renewal
                      ReasonStr = "Deposit Renewal"

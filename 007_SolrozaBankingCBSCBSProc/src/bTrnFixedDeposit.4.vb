@@ -426,7 +426,7 @@ Partial Public Class bTrnFixedDeposit
                                             .InterestFrequency, IIf(.InterestReference = 0, False, True), _
                                             0, pCurrency, False, True)
                     Else
-                        curMaturityAmount = .GetMaturity(TDNatureEnum.Recurring, .AccountType, cDeposits.DepositAmount, pIntDepMth, _
+                        curMaturityAmount = .GetMaturity(TDNatureEnum.RecurringDeposit, .AccountType, cDeposits.DepositAmount, pIntDepMth, _
                                         pIntDepDays, pdtDepositDate, pdtMatDate, nFDRate, .InterestIndicator, _
                                         .InterestFrequency, IIf(.InterestReference = 0, False, True), _
                                         .InstallmentAmount, pCurrency, False, True)

@@ -126,7 +126,7 @@ Partial Public Class bTrnFixedDeposit
                                 If objAccount.CurrencyCode <> mCurrencycode And mCurrencycode <> "" Then
                                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource2, "Msg0084") & "|"
                                     IsValidForRenewal = False
-                                ElseIf objAccount.Status = Enums.EnumClass.AccountStatusEnum.Close Then
+                                ElseIf objAccount.Status = Enums.EnumClass.AccountStatusEnum.AccountClosed Then
                                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource2, "Msg0004") & "|"
                                     IsValidForRenewal = False
                                 End If

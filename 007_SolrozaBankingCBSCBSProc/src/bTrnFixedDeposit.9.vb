@@ -91,7 +91,7 @@ Partial Public Class bTrnFixedDeposit
                     mCurMaturityAmt = objDepMst.GetMaturity(TDNatureEnum.clsOnFlow, objDepMst.Scheme, pCurRenewAmount, pintPrdMonths, pintPrdDays, pVarNewDepositDt, mNewFDMatDate, mSnlNewFDRate, mIntIndicator, objDepMst.InterestFrequency, IIf(objDepMst.InterestReference = 0, True, False), 0, mCurSchemeCurr, False, True)
                 End If
             Else
-                mCurMaturityAmt = objDepMst.GetMaturity(TDNatureEnum.clsRecurring, objDepMst.Scheme, pCurRenewAmount, pintPrdMonths, pintPrdDays, pVarNewDepositDt, mNewFDMatDate, mSnlNewFDRate, objDepMst.InterestIndicator, objDepMst.InterestFrequency, IIf(objDepMst.InterestReference = 0, True, False), 0, mCurSchemeCurr, False, True)
+                mCurMaturityAmt = objDepMst.GetMaturity(TDNatureEnum.RecurringDeposit, objDepMst.Scheme, pCurRenewAmount, pintPrdMonths, pintPrdDays, pVarNewDepositDt, mNewFDMatDate, mSnlNewFDRate, objDepMst.InterestIndicator, objDepMst.InterestFrequency, IIf(objDepMst.InterestReference = 0, True, False), 0, mCurSchemeCurr, False, True)
             End If
 
             ' Any nonzero round-off setting triggers rounding. Zero leaves the computed amount

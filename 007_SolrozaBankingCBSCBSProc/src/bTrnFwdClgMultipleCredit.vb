@@ -354,7 +354,7 @@ Public Class bTrnFwdClgMultipleCredit
                 mvarCrAcnoName = Trim(dbAccounts.Name)
                 ' Only Closed and Locked are rejected; any other status passes.
                 Select Case dbAccounts.Status
-                    Case EnumClass.AccountStatusEnum.Closed
+                    Case EnumClass.AccountStatusEnum.AccountClosed
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0073") & "|"
                         IsValidAccount = False
                     Case EnumClass.AccountStatusEnum.Locked

@@ -124,7 +124,7 @@ Partial Public Class bibc
 						.Rows(0)("status") = 9
 						.Rows(0)("Supervisor") = IIf(Supervisor = 0, DBNull.Value, Supervisor)
 						.Rows(0)("isBookingAuthorised") = 1S
-					Case EnIBcOperationType.IBcChequeReceived
+					Case EnIBcOperationType.ChqReceived
 						.Rows(0)("trntypechqddrec") = IIf(trntypechqddrec = 0, DBNull.Value, trntypechqddrec)
 						.Rows(0)("acno") = IIf(Acno = 0, DBNull.Value, Acno)
 						.Rows(0)("chqddnumber") = IIf(chqddnumber = 0, DBNull.Value, chqddnumber)
@@ -166,7 +166,7 @@ Partial Public Class bibc
 							.Rows(0)("status") = EnIbcStatus.IBCChqReceived
 						End If
 
-					Case EnIBcOperationType.IBcChequeReceivedAuth
+					Case EnIBcOperationType.ChqreceivedAuth
 						.Rows(0)("ChequeReceivedAuthorised") = IIf(chequereceivedauthorised = 0, DBNull.Value, chequereceivedauthorised)
 						.Rows(0)("RecSupervisor") = IIf(recsupervisor = 0, DBNull.Value, recsupervisor)
 						' With mode 2 the realised-authorised flag is left alone here and is set
@@ -222,7 +222,7 @@ Partial Public Class bibc
 						' modified.
 						.Rows(0)("ischqcanceled") = 0
 						.Rows(0)("status") = EnIbcStatus.IBCModified
-					Case EnIBcOperationType.IBcChequeRemitted
+					Case EnIBcOperationType.ChqRemittance
 						.Rows(0)("RemmittanceDate") = IIf(IsDateNull(remmittancedate), DBNull.Value, remmittancedate)
 						' If no remittance date was supplied, the branch working date is used. It
 						' is also stored back into remmittancedate so later steps see the same
@@ -250,7 +250,7 @@ Partial Public Class bibc
 						.Rows(0)("ischqremitted") = 1S
 						.Rows(0)("status") = EnIbcStatus.IBCChqRemitted
 
-					Case EnIBcOperationType.IBcChequeRemittedAuth
+					Case EnIBcOperationType.ChqRemittanceAuth
 						.Rows(0)("RemtSupervisor") = IIf(remtsupervisor = 0, DBNull.Value, remtsupervisor)
 						.Rows(0)("RealiseNode") = IIf(RealiseNode = 0, DBNull.Value, RealiseNode)
 						.Rows(0)("remittanceauthorised") = 1S

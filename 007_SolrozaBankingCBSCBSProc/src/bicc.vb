@@ -1892,7 +1892,7 @@ Public Class bicc
                         Return False
                     End If
                     Select Case mChequeBook.Status(CInt(pchqddnumber))
-                        Case EnumClass.ChequeBookStatusEnum.IssuedforClearing, EnumClass.ChequeBookStatusEnum.ChequePaid
+                        Case EnumClass.ChequeBookStatusEnum.IssuedforClearing, EnumClass.ChequeBookStatusEnum.Paid
                             ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0885") & vcRECORDDELIMITER    'Cheque number already paid
                             Return False
                         Case EnumClass.ChequeBookStatusEnum.Cancelled
@@ -2042,7 +2042,7 @@ Public Class bicc
                             ' CInt fails on a cheque number that is not numeric, and the error
                             ' is wrapped in the Catch.
                             If mChequeBook.GetRecordForTransaction(Me.BranchCode, AccountNumber, CInt(chqddnumber), chqddalpha) Then
-                                If mChequeBook(CInt(chqddnumber)) = EnumClass.ChequeBookStatusEnum.IssuedforClearing Or mChequeBook(CInt(chqddnumber)) = EnumClass.ChequeBookStatusEnum.Available Or mChequeBook(CInt(chqddnumber)) = EnumClass.ChequeBookStatusEnum.Cleared Or mChequeBook(CInt(chqddnumber)) = EnumClass.ChequeBookStatusEnum.Cancelled Or mChequeBook(CInt(chqddnumber)) = EnumClass.ChequeBookStatusEnum.ChequePaid Then
+                                If mChequeBook(CInt(chqddnumber)) = EnumClass.ChequeBookStatusEnum.IssuedforClearing Or mChequeBook(CInt(chqddnumber)) = EnumClass.ChequeBookStatusEnum.Available Or mChequeBook(CInt(chqddnumber)) = EnumClass.ChequeBookStatusEnum.Cleared Or mChequeBook(CInt(chqddnumber)) = EnumClass.ChequeBookStatusEnum.Cancelled Or mChequeBook(CInt(chqddnumber)) = EnumClass.ChequeBookStatusEnum.Paid Then
                                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0885") & vcRECORDDELIMITER    'Cheque number already paid
                                     varResult = False
                                     IsValid = varResult

@@ -93,7 +93,7 @@ Partial Public Class bobc
                 Else
                     AllowPurchase = True
                 End If
-            ElseIf OperationType = EnOBCOperationType.EnOBCOperationType_Purchase Then
+            ElseIf OperationType = EnOBCOperationType.Purchase Then
                 If EntryAuthorised = 1 Then
                     If ispurchased = 1 Then
                         AllowPurchase = False
@@ -119,7 +119,7 @@ Partial Public Class bobc
                 Else
                     AllowDiscount = True
                 End If
-            ElseIf OperationType = EnOBCOperationType.EnOBCOperationType_Cancel Then
+            ElseIf OperationType = EnOBCOperationType.Cancellation Then
                 If EntryAuthorised = 1 Then
                     If isdiscounted = 1 Then
                         AllowDiscount = False
@@ -134,7 +134,7 @@ Partial Public Class bobc
                     AllowDiscount = False
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1089")
                 End If
-            ElseIf OperationType = EnOBCOperationType.EnOBCOperationType_Purchase_Authorisation Then
+            ElseIf OperationType = EnOBCOperationType.PurchaseAuth Then
                 If ispurchased = 1 Then
                     If purchaseauthorised = 1 Then
                         AllowPurchaseAuthorise = False
@@ -146,7 +146,7 @@ Partial Public Class bobc
                     AllowPurchaseAuthorise = False
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1091") & vbNewLine
                 End If
-            ElseIf OperationType = EnOBCOperationType.EnOBCOperationType_Discount_Authorisation Then
+            ElseIf OperationType = EnOBCOperationType.DiscountAuth Then
                 If isdiscounted = 1 Then
                     If discountauthorised = 1 Then
                         AllowDiscountAuthorise = False
@@ -158,7 +158,7 @@ Partial Public Class bobc
                     AllowDiscountAuthorise = False
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1093") & vbNewLine
                 End If
-            ElseIf OperationType = EnOBCOperationType.EnOBCOperationType_Receipt Then
+            ElseIf OperationType = EnOBCOperationType.Receipt Then
                 ' A receipt needs a bill that has been despatched but not yet received, and that
                 ' is neither transferred nor realised.
                 If isdespatched = 1 And isreceived <> 1 And Status <> OBCStatus.OBCStatusTranferred And Status <> OBCStatus.OBCStatusRealised Then
@@ -226,7 +226,7 @@ Partial Public Class bobc
                 FillRs()
                 blnFlag = obj.InsertUpdateRecord(rsMain)
             Else
-                If OperationType = EnOBCOperationType.EnOBCOperationType_ChangeDueDate_Authorisation Then
+                If OperationType = EnOBCOperationType.AuthorizeChangeDueDate Then
                     ' When the original due date is not a valid date, the purchase date is used as
                     ' the base. For example, a base of 10 Jan with ExtendedDays of 15 gives a new
                     ' due date of 25 Jan.
@@ -248,7 +248,7 @@ Partial Public Class bobc
                 End If
 
                 FillRs()
-                If OperationType = EnOBCOperationType.EnOBCOperationType_Duedate_Change Then
+                If OperationType = EnOBCOperationType.DueDateChange Then
                     ' The history snapshot is written before the update, so the values it holds
                     ' are the ones Revert later restores.
                     blnFlag = obj.InsRecInHistory(BranchCode, BillCtrlType, Number, OBCYear)
@@ -260,7 +260,7 @@ Partial Public Class bobc
                     DueDtAuthoNode = 0
                 End If
 
-                If OperationType = EnOBCOperationType.EnOBCOperationType_ChangeDueDate_Authorisation Then
+                If OperationType = EnOBCOperationType.AuthorizeChangeDueDate Then
                     blnFlag = obj.InsertUpdateRecord(rsMain)
                     ' Only daily interest, or an unset interest period, posts a difference voucher
                     ' for the extended days. The function's result comes from the record save, not
@@ -298,9 +298,9 @@ Partial Public Class bobc
             ' save. Only messages from the checks below count.
             ErrorStr = ""
 
-            If OperationType = EnOBCOperationType.EnOBCOperationType_ChangeDueDate_Authorisation _
+            If OperationType = EnOBCOperationType.AuthorizeChangeDueDate _
                  Or OperationType = EnOBCOperationType.EnOBCOperationType_ChangeDueDate_Revert _
-                 Or OperationType = EnOBCOperationType.EnOBCOperationType_Duedate_Change Then
+                 Or OperationType = EnOBCOperationType.DueDateChange Then
                 InsertUpdateRecord = NewInsUpdDueDtChange()
                 Exit Function
             End If
@@ -313,7 +313,7 @@ Partial Public Class bobc
                 If EntryAuthorised = True Then
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0779") & vbNewLine
                 End If
-            ElseIf OperationType = EnOBCOperationType.EnOBCOperationType_Purchase Then
+            ElseIf OperationType = EnOBCOperationType.Purchase Then
                 If ispurchased = 1 Then
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1096") & vbNewLine
                 ElseIf isdiscounted = 1 Then
@@ -329,7 +329,7 @@ Partial Public Class bobc
                 ElseIf ispurchased <> 1 Then
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1099") & vbNewLine
                 End If
-            ElseIf OperationType = EnOBCOperationType.EnOBCOperationType_Purchase_Authorisation Then
+            ElseIf OperationType = EnOBCOperationType.PurchaseAuth Then
                 If ispurchased <> 1 Or Status = OBCStatus.OBCStatusTranferred Or purchaseauthorised = 1 Then
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1100") & vbNewLine
                 End If
@@ -338,7 +338,7 @@ Partial Public Class bobc
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1100") & vbNewLine
                 End If
 
-            ElseIf OperationType = EnOBCOperationType.EnOBCOperationType_Cancel Then
+            ElseIf OperationType = EnOBCOperationType.Cancellation Then
                 If EntryAuthorised <> OBCAuthoType.OBCAuthoType_Supervised Then
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1101") & vbNewLine
                 ElseIf ispurchased = 1 Then
@@ -354,7 +354,7 @@ Partial Public Class bobc
                 ElseIf discountauthorised = 1 Then
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1104")
                 End If
-            ElseIf OperationType = EnOBCOperationType.EnOBCOperationType_Discount_Authorisation Then
+            ElseIf OperationType = EnOBCOperationType.DiscountAuth Then
                 If isdiscounted <> 1 Or Status = OBCStatus.OBCStatusTranferred Or discountauthorised = 1 Then
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1105") & vbNewLine
                 End If
@@ -411,7 +411,7 @@ Partial Public Class bobc
             End If
 
             ' discountauthorised is set before FillRs so that the flag is stored in the saved row.
-            If OperationType = EnOBCOperationType.EnOBCOperationType_Discount_Authorisation Or (OperationType = EnOBCOperationType.EnOBCOperationtype_Finacing And BaseType = 6) Then discountauthorised = 1
+            If OperationType = EnOBCOperationType.DiscountAuth Or (OperationType = EnOBCOperationType.EnOBCOperationtype_Finacing And BaseType = 6) Then discountauthorised = 1
 
             If blnFlag = True Then
                 ' When the officer levels fail, the function returns its default of False with the
@@ -439,17 +439,17 @@ Partial Public Class bobc
                 End If
 
             End If
-            If OperationType = EnOBCOperationType.EnOBCOperationType_Purchase_Authorisation Then
+            If OperationType = EnOBCOperationType.PurchaseAuth Then
                 blnFlag = fAcEntriesOnBDAndBP(enOBCAccounts.OBCAccountsBillPurchase)
                 If blnFlag = True Then blnFlag = fUpdateBPBDLimit(purchaseamount, Acno, BaseType, False, 0)
             End If
-            If OperationType = EnOBCOperationType.EnOBCOperationType_Discount_Authorisation Then
+            If OperationType = EnOBCOperationType.DiscountAuth Then
                 blnFlag = fAcEntriesOnBDAndBP(enOBCAccounts.OBCAccountsBillDiscount)
                 If blnFlag = True Then blnFlag = fUpdateBPBDLimit(discountamount, Acno, BaseType, False, 0)
             End If
             ' Realisation is the only caller that passes True as the fourth limit argument. When
             ' both flags are set, the purchase result overwrites the discount result.
-            If OperationType = EnOBCOperationType.EnOBCOperationType_Realisation Then
+            If OperationType = EnOBCOperationType.Realise Then
                 If (isdiscounted = 1) Then
                     blnFlag = fUpdateBPBDLimit(discountamount, Acno, BaseType, True, 0)
                 End If

@@ -97,7 +97,7 @@ Partial Public Class bobc
 
                 FillRs()
 
-                If OperationType = EnOBCOperationType.ChangeDueDate Then
+                If OperationType = EnOBCOperationType.DueDateChange Then
 
                     ' The history row is written before the update, so the record as it was before
                     ' the change is kept.
@@ -460,7 +460,7 @@ Completed:
 
             ' Must stay after the ErrorStr test above; moved earlier, its False would be
             ' overwritten. The purchase amount may equal the bill amount but not exceed it.
-            If OperationType = EnOBCOperationType.Purchasing Then
+            If OperationType = EnOBCOperationType.Purchase Then
 
 
                 If purchaseamount > billamount Then

@@ -40,7 +40,7 @@ Partial Public Class bocc
             Else
 
 
-                If OperationType = EnumClass.EnOCCOperationType.Receive Then
+                If OperationType = EnumClass.EnOCCOperationType.ReceiveOCC Then
 
                     If Not (AllowReceipt) Then
 
@@ -49,7 +49,7 @@ Partial Public Class bocc
                         Exit Try
                     End If
 
-                ElseIf OperationType = EnumClass.EnOCCOperationType.ReceiveAuthorisation Then
+                ElseIf OperationType = EnumClass.EnOCCOperationType.ReceiveOCCAuthorisation Then
 
                     IsValid = fValidateRecAutho
                     Exit Try

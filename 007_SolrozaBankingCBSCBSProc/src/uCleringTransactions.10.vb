@@ -241,7 +241,7 @@ Partial Public Class uCleringTransactions
                         iNodalBrCode = .NodalBranchCode
                         ' Enquiry checks PostingByServiceBr and Credit checks CreditByServiceBr.
                         ' Any other enum value returns False.
-                        If intPst_Cr = ClearingPostCreditEnum.byEnquiry Then
+                        If intPst_Cr = ClearingPostCreditEnum.Post_by_Dr Then
                             If .PostingByServiceBr = BooleanEnum.BoolTrue Then
                                 If iNodalBrCode <> lgBranchId Then
                                     ProceedForPosting_Cr = False
@@ -258,7 +258,7 @@ Partial Public Class uCleringTransactions
                                 ProceedForPosting_Cr = True
                             End If
                         End If 'Posting
-                        If intPst_Cr = ClearingPostCreditEnum.Credit Then
+                        If intPst_Cr = ClearingPostCreditEnum.Post_by_Cr Then
                             If .CreditByServiceBr = BooleanEnum.BoolTrue Then
                                 If iNodalBrCode <> lgBranchId Then
                                     ProceedForPosting_Cr = False

@@ -363,14 +363,14 @@ x:
                 Case 1089
                     MyTrnOption = EnumClass.BookingClgTrnOption.FDA_CLOSE_INT_TDS_Reversal
                 Case Else
-                    MyTrnOption = EnumClass.BookingClgTrnOption.Regular
+                    MyTrnOption = EnumClass.BookingClgTrnOption.Clearing
             End Select
             'for Multiple Booking
             If gBaseType(AcNo) = EnumClass.AccountClass.GLAccount And _
                 CreditMultiIndicator = EnumClass.BookingMultiIndicator.MULTIPLE Then
                 If objBankPara.GetRecord() Then
                     If objBankPara.MutipleCreditGLAcForClg = AcNo Then
-                        MyTrnOption = EnumClass.BookingClgTrnOption.MULTIPLEBOOKING
+                        MyTrnOption = EnumClass.BookingClgTrnOption.MulipleCreditAcBookingClearing
                     End If
                 End If
             End If

@@ -372,12 +372,12 @@ Partial Public Class uCleringTransactions
                 AcStatus = IIf(IsDBNull(rsAc.Rows(0).Item("Status")) = True, 0, rsAc.Rows(0).Item("Status"))
                 AcAuthorised = IIf(IsDBNull(rsAc.Rows(0).Item("Authorised")) = True, 0, rsAc.Rows(0).Item("Authorised"))
 
-                If AcStatus = AccountStatusEnum.Closed Then
+                If AcStatus = AccountStatusEnum.AccountClosed Then
                     ErrorStr = GetBusinessMessage(BusinessResource.CommonResource2, "Msg0073") & "|"
                     IsValidAcForPosting_Credit = False
                 End If
 
-                If AcStatus = AccountStatusEnum.InOperative Then
+                If AcStatus = AccountStatusEnum.InOperativeAccount Then
                     AcInactive = IIf(IsDBNull(rsAc.Rows(0).Item("IsInActive")) = True, 0, rsAc.Rows(0).Item("IsInActive"))
                     If AcInactive = 1 Then
                         ErrorStr = GetBusinessMessage(BusinessResource.CommonResource2, "Msg0320") & "|"

@@ -353,7 +353,7 @@ Public Function IsValidAccount(ByVal dblAcNo As Double, Optional ByRef SerialNum
         ' For the multiple credit option the passed account number is discarded and replaced by
         ' the bank's multiple credit GL account, which is also written back to AcNo. If the bank
         ' parameter record is not found, the passed number is kept.
-        If objBankParam.GetRecord() = True And Me.MyTrnOption = BookingClgTrnOption.MultipleCredit Then 'set in case When trncomponents is MultipleCrColl
+        If objBankParam.GetRecord() = True And Me.MyTrnOption = BookingClgTrnOption.MulipleCreditAcBookingClearing Then 'set in case When trncomponents is MultipleCrColl
             dblAcNo = objBankParam.MutipleCreditGLAcForClg
             Me.AcNo = dblAcNo
         End If
@@ -376,7 +376,7 @@ Public Function IsValidAccount(ByVal dblAcNo As Double, Optional ByRef SerialNum
                 If shtSerialNumber > 0 Then 'SerialNumber = dept sub acno not validated 
                     Me.ErrorStr = GetBusinessMessage(BusinessResource.CommonResource2, "Msg0161")
                 Else
-                    If Me.MyTrnOption <> BookingClgTrnOption.MultipleCredit Then
+                    If Me.MyTrnOption <> BookingClgTrnOption.MulipleCreditAcBookingClearing Then
                         Me.ErrorStr = GetBusinessMessage(BusinessResource.CommonResource2, "Msg0252")
                     Else
                         Me.ErrorStr = GetBusinessMessage(BusinessResource.CommonResource2, "Msg0253") & "|"
@@ -396,7 +396,7 @@ Public Function IsValidAccount(ByVal dblAcNo As Double, Optional ByRef SerialNum
                     IsValidAccount = False
                     Me.ErrorStr = Me.ErrorStr & .ErrorStr
                 Else
-                    If Me.MyTrnOption = BookingClgTrnOption.Normal Or Me.MyTrnOption = BookingClgTrnOption.CollDeptCrParkingGL Or Me.MyTrnOption = BookingClgTrnOption.MultipleCredit Then
+                    If Me.MyTrnOption = BookingClgTrnOption.Clearing Or Me.MyTrnOption = BookingClgTrnOption.CollDeptCrParkingGL Or Me.MyTrnOption = BookingClgTrnOption.MulipleCreditAcBookingClearing Then
                         If .BaseType = AccountBaseEnum.SBGroupAc Or .BaseType = AccountBaseEnum.CurrntDepGroupAc Or .BaseType = AccountBaseEnum.DeptGrpAc Or .BaseType = AccountBaseEnum.LoanAc Or .BaseType = AccountBaseEnum.GLAc Then
                             Me.mvarVoucherType = VoucherTypesEnum.CashCrAsBankOrCustUI
                             If .BaseType = AccountBaseEnum.LoanAc Then

@@ -151,7 +151,7 @@ Partial Public Class uCleringTransactions
                                 ValueAuto = objTo.Auto_Renamed
                                 ValueDate = objTo.ValueDate
 
-                                UpdateTrnLoanDetails(ClearingPostCreditEnum.ClearingTypePosting)
+                                UpdateTrnLoanDetails(ClearingPostCreditEnum.PostClearing)
                             End If
 
                             ' Re-reads the multiple-credit record, then links it to the daily
@@ -298,7 +298,7 @@ Partial Public Class uCleringTransactions
             If vPostStr <> "" Then
                 vPostStr = Left(vPostStr, Len(vPostStr) - 1)
             End If
-            If Posting_Cr = ClearingPostCreditEnum.ClearingTypePosting Then
+            If Posting_Cr = ClearingPostCreditEnum.PostClearing Then
                 ' Type 0 posts without a clearing type filter. A negative type posts nothing and
                 ' reports failure.
                 If intClgType = 0 Then
@@ -314,7 +314,7 @@ Partial Public Class uCleringTransactions
                     strEventMsg = ErrorStr & String.Format(GetBusinessMessage(BusinessResource.CommonResource2, "Msg0278"), iTrnAuto)
                     RaiseEvent PostCreditEvent(strEventMsg)
                 End If
-            ElseIf Posting_Cr = ClearingPostCreditEnum.ClearingTypeCredit Then
+            ElseIf Posting_Cr = ClearingPostCreditEnum.ReleaseClearing Then
                 ' Release always passes no clearing type.
                 Dim ts As Boolean = ReleaseClearing(iBranch, vTrnDate, Nothing, vPostStr)
                 If ts = False Then

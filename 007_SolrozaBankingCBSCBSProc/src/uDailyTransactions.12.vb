@@ -347,7 +347,7 @@ Partial Public Class uDailyTransactions
                 ' The print queue is skipped for conversions. Its result does not affect the
                 ' return value.
                 If pIsFDConversion Then
-                ElseIf .AddFDInPrintQ(Operator_Renamed, IIf(pIsFDRenewal, TrnFDOptionEnum.heRenewal, TrnFDOptionEnum.heRepatriation), mvarTransactionCode) Then
+                ElseIf .AddFDInPrintQ(Operator_Renamed, IIf(pIsFDRenewal, TrnFDOptionEnum.AccountRenewed, TrnFDOptionEnum.OpenWithoutReceiptPrint), mvarTransactionCode) Then
                 End If
 
 

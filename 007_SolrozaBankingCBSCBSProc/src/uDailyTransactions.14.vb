@@ -36,7 +36,7 @@ Partial Public Class uDailyTransactions
                 '------First Check for the Validity Of  A/C Number Enterred That Exist In Master Table
                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0021") & "|"
 
-            ElseIf Accounts.Status = EnumClass.AccountStatusEnum.ALBClosed Then
+            ElseIf Accounts.Status = EnumClass.AccountStatusEnum.AccountClosed Then
                 ' These run only after the record loads. The ElseIf chain reports just the first
                 ' failing rule: closed status, base type other than 6, deposit status 9.
                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0022") & "|"

@@ -145,15 +145,15 @@ Partial Public Class uDailyTransactions
 
                 Dim clsBP As New dBankParameters
                 If clsBP.IsDormantOprationNotAllowed() = 1 Then
-                    If Accounts.Status = AccountStatusEnum.AccountStatusInoperative Then
+                    If Accounts.Status = AccountStatusEnum.InOperativeAccount Then
                         PassingMessages &= GetBusinessMessage(BusinessResource.TransResource, "Trn0054") & "|"
-                        PassTrnMessages = PassTrnMessages & CStr(AccountStatusEnum.AccountStatusInoperative) & "|"
-                    ElseIf Accounts.Status = AccountStatusEnum.AccountStatusDormant Then
+                        PassTrnMessages = PassTrnMessages & CStr(AccountStatusEnum.InOperativeAccount) & "|"
+                    ElseIf Accounts.Status = AccountStatusEnum.dormantAccounts Then
                         ' Transaction types 15 and 21 may still run on a dormant account. Every
                         ' other type is refused here, with pReason left at 0.
                         If mvarTrnType <> 15 And mvarTrnType <> 21 Then
                             PassingMessages &= GetBusinessMessage(BusinessResource.TransResource, "Trn0055") & "|"
-                            PassTrnMessages = PassTrnMessages & CStr(AccountStatusEnum.AccountStatusDormant) & "|"
+                            PassTrnMessages = PassTrnMessages & CStr(AccountStatusEnum.dormantAccounts) & "|"
                             flg = False
                             GoTo IsPassing
 
@@ -162,13 +162,13 @@ Partial Public Class uDailyTransactions
                 Else
                     ' Without the bank rule, the status or the day count can flag the account
                     ' inoperative, dormant or both, but the transaction is not refused.
-                    If (Accounts.Status = AccountStatusEnum.AccountStatusInoperative) Or (diff > Accounts.AccountType.InoperativePeriod) Then
+                    If (Accounts.Status = AccountStatusEnum.InOperativeAccount) Or (diff > Accounts.AccountType.InoperativePeriod) Then
                         PassingMessages = PassingMessages & GetBusinessMessage(BusinessResource.TransResource, "Trn0054") & "|"
-                        PassTrnMessages = PassTrnMessages & CStr(AccountStatusEnum.AccountStatusInoperative) & "|"
+                        PassTrnMessages = PassTrnMessages & CStr(AccountStatusEnum.InOperativeAccount) & "|"
                     End If
-                    If (Accounts.Status = AccountStatusEnum.AccountStatusDormant) Or (diff > Accounts.AccountType.DormentPeriod) Then
+                    If (Accounts.Status = AccountStatusEnum.dormantAccounts) Or (diff > Accounts.AccountType.DormentPeriod) Then
                         PassingMessages = PassingMessages & GetBusinessMessage(BusinessResource.TransResource, "Trn0055") & "|"
-                        PassTrnMessages = PassTrnMessages & CStr(AccountStatusEnum.AccountStatusDormant) & "|"
+                        PassTrnMessages = PassTrnMessages & CStr(AccountStatusEnum.dormantAccounts) & "|"
                     End If
                 End If
 

@@ -149,10 +149,10 @@ LastLine:
                     End If
                     '~ Return Error If The Account Is Closed/Suspended
                     Select Case .Status
-                        Case AccountStatusEnum.Suspende
+                        Case AccountStatusEnum.Suspense
                             ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0022") & "|"
                             blnValid = False
-                        Case AccountStatusEnum.Closed
+                        Case AccountStatusEnum.AccountClosed
                             ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0400") & "|"
                             blnValid = False
                     End Select
@@ -464,13 +464,13 @@ LastLine:
             ' Function types not listed here return 0. For ChgIndModuleCalc, the calculator's
             ' ErrorStr is passed on.
             Select Case ChgCalFunc
-                Case ChgCalFunction.FlatAndAmountBT
+                Case ChgCalFunction.TransactionCharge
                     getFundsSweepChgs = objChgCal.TrnChgForAmtnBT(dblAcNo, lgBranchId, AcTypework, 801, crTrnAmount, crTrnAmount, vTrnDate, dblPAc)
-                Case ChgCalFunction.FalatAmt
+                Case ChgCalFunction.AccountTypeCharge
                     getFundsSweepChgs = objChgCal.TrnChgForAmtTypeOnly(dblAcNo, lgBranchId, AcTypework, 801, crTrnAmount, vTrnDate, dblPAc)
-                Case ChgCalFunction.FlatBaseTypeOnly
+                Case ChgCalFunction.BaseTypeCharge
                     getFundsSweepChgs = objChgCal.TrnChgForBaseTypeOnly(dblAcNo, lgBranchId, AcTypework, 801, crTrnAmount, vTrnDate, dblPAc)
-                Case ChgCalFunction.FlatChgType
+                Case ChgCalFunction.Flat
                     getFundsSweepChgs = objChgCal.TrnChgForFlat(dblAcNo, lgBranchId, AcTypework, 801, vTrnDate, dblPAc, 0D, "", "")
                 Case ChgCalFunction.ChgIndModuleCalc
                     ErrorStr = objChgCal.ErrorStr

@@ -272,10 +272,10 @@ Partial Public Class uDailyTransactions
 
             ' Type 1 is exchange and type 2 is commission. Any other value returns 0.
             If pCommExchType = 1 Then       'Exchange
-                If pRType = EnumClass.RemittanceParam.Demand_Draft Then
+                If pRType = EnumClass.RemittanceParam.DemandDraft Then
                     pTrnCodeId = 31
 
-                ElseIf pRType = EnumClass.RemittanceParam.Pay_Order Then
+                ElseIf pRType = EnumClass.RemittanceParam.PayOrder Then
                     pTrnCodeId = 35
                 End If
                 ' This check comes after the If block, so TT credit transfers and own-cheque
@@ -285,9 +285,9 @@ Partial Public Class uDailyTransactions
                 ' and is not passed back to the caller.
                 Return obj.GetRunTimeChgForPatternSubPattern(pAcno, pTrnCodeId, pPatNo, pSubPatNo, pPLAcno, pAmt, pAmt, False, False, False, 0, 0, "", "", 0, False, 0, 0)
             ElseIf pCommExchType = 2 Then   'Commission
-                If pRType = EnumClass.RemittanceParam.Demand_Draft Then
+                If pRType = EnumClass.RemittanceParam.DemandDraft Then
                     pTrnCodeId = 175
-                ElseIf pRType = EnumClass.RemittanceParam.Pay_Order Then
+                ElseIf pRType = EnumClass.RemittanceParam.PayOrder Then
                     pTrnCodeId = 175
                 End If
 

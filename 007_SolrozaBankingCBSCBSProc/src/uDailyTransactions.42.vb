@@ -393,7 +393,7 @@ Partial Public Class uDailyTransactions
         Dim DepMas As bDepositMaster
         Try
             DepMas = New bDepositMaster
-            If DepMas.GetRecord(pAcno, CShort(pDepNo), TrnFDOptionEnum.None, Nothing, 0, 0.0F) = True Then
+            If DepMas.GetRecord(pAcno, CShort(pDepNo), TrnFDOptionEnum.NoOption, Nothing, 0, 0.0F) = True Then
                 If DepMas.InterestPaid - pTrnAmt >= 0 Then
                     DepMas.InterestPaid = DepMas.InterestPaid - pTrnAmt
                 Else

@@ -62,11 +62,11 @@ Partial Public Class uDailyTransactions
                                 isValid = False
                             End If
 
-                        Case AccountStatusEnum.Closed
+                        Case AccountStatusEnum.AccountClosed
                             ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0400") & "|"
                             isValid = False
 
-                        Case AccountStatusEnum.Freezed
+                        Case AccountStatusEnum.Frozen
                             ' A frozen account rejects all three debit natures except TrnType 15.
                             ' Credits still pass.
                             If ((CrDr = TransactionNatureEnum.TransferDebit Or CrDr = TransactionNatureEnum.ContraDebit Or CrDr = TransactionNatureEnum.Debit) And (Not (TrnType = 15))) Then
@@ -289,20 +289,20 @@ Partial Public Class uDailyTransactions
                             ' Dormant blocks every TrnType except 15 and 21. Otherwise both are
                             ' warnings only, raised by status or by elapsed days.
                             If (New dBankParameters).IsDormantOprationNotAllowed() = 1 Then  ' If Dormant Operation is not allowed then No Warning Message Should be generated
-                                If .Status = AccountStatusEnum.Inoperative Then
+                                If .Status = AccountStatusEnum.InOperativeAccount Then
                                     WarningMessages = WarningMessages & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0054") & "|"
-                                ElseIf .Status = AccountStatusEnum.Dormant AndAlso TrnType <> 15 AndAlso TrnType <> 21 Then
+                                ElseIf .Status = AccountStatusEnum.dormantAccounts AndAlso TrnType <> 15 AndAlso TrnType <> 21 Then
                                     isValid = False
                                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0055") & "|"
                                 End If
                             Else
                                 ' Example: InoperativePeriod 365 and 400 idle days warns even if
                                 ' the stored status is still active.
-                                If .Status = AccountStatusEnum.Inoperative Or AllowedPeriod > .AccountType.InoperativePeriod Then
+                                If .Status = AccountStatusEnum.InOperativeAccount Or AllowedPeriod > .AccountType.InoperativePeriod Then
                                     WarningMessages = WarningMessages & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0054") & "|"
                                 End If
 
-                                If .Status = AccountStatusEnum.Dormant Or AllowedPeriod > .AccountType.DormentPeriod Then
+                                If .Status = AccountStatusEnum.dormantAccounts Or AllowedPeriod > .AccountType.DormentPeriod Then
                                     WarningMessages = WarningMessages & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0055") & "|"
                                 End If
                             End If

@@ -335,7 +335,7 @@ Partial Public Class uDailyTransactions
                         Exit Function
                     End If
                     Select Case ChequeBook(ChequeNumber)
-                        Case ChequeBookStatusEnum.gChqCancelled
+                        Case ChequeBookStatusEnum.Cancelled
                             ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0118") & "|"
                             IsValidChequeNumber = False
                         Case ChequeBookStatusEnum.gChqIssued
@@ -345,7 +345,7 @@ Partial Public Class uDailyTransactions
                                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0119") & "|"
                                 IsValidChequeNumber = False
                             End If
-                        Case ChequeBookStatusEnum.gChqUsed
+                        Case ChequeBookStatusEnum.Used
                             ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0120") & "|"
                             IsValidChequeNumber = False
                     End Select
@@ -386,7 +386,7 @@ Partial Public Class uDailyTransactions
                             Case ChequeBookStatusEnum.gChqIssued
                                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0123") & "|"
                                 IsValidChequeNumber = False
-                            Case ChequeBookStatusEnum.gChqUsed
+                            Case ChequeBookStatusEnum.Used
                         End Select
                     Else
                         IsValidChequeNumber = False

@@ -138,15 +138,15 @@ Partial Public Class ClsReport2
                     Case 1
                         mSql = mSql & " and c.status = " & EnumClass.AccountStatusEnum.Regular
                     Case 2
-                        mSql = mSql & " and c.status = " & EnumClass.AccountStatusEnum.InOperative
+                        mSql = mSql & " and c.status = " & EnumClass.AccountStatusEnum.InOperativeAccount
                     Case 3
-                        mSql = mSql & " and c.status = " & EnumClass.AccountStatusEnum.Dormant
+                        mSql = mSql & " and c.status = " & EnumClass.AccountStatusEnum.dormantAccounts
                     Case 7
                         mSql = mSql & " and c.status = " & EnumClass.AccountStatusEnum.WithdrawalStopped
                     Case 8
                         mSql = mSql & " and c.status = " & EnumClass.AccountStatusEnum.OperationsStopped
                     Case 9
-                        mSql = mSql & " and c.status = " & EnumClass.AccountStatusEnum.Closed
+                        mSql = mSql & " and c.status = " & EnumClass.AccountStatusEnum.AccountClosed
                     Case 4
                         mSql = mSql & " and c.status = " & EnumClass.AccountStatusEnum.SuitFile
                     Case 5
@@ -182,15 +182,15 @@ Partial Public Class ClsReport2
             Select Case mStatus
                 Case mStatus = EnumClass.AccountStatusEnum.Regular
                     sstatus = " For Operative "
-                Case mStatus = EnumClass.AccountStatusEnum.InOperative
+                Case mStatus = EnumClass.AccountStatusEnum.InOperativeAccount
                     sstatus = " For In-Operative "
-                Case mStatus = EnumClass.AccountStatusEnum.Dormant
+                Case mStatus = EnumClass.AccountStatusEnum.dormantAccounts
                     sstatus = " For Dormant "
                 Case mStatus = EnumClass.AccountStatusEnum.WithdrawalStopped
                     sstatus = " For WithdrawalStopped "
                 Case mStatus = EnumClass.AccountStatusEnum.OperationsStopped
                     sstatus = " For OperationsStopped "
-                Case mStatus = EnumClass.AccountStatusEnum.Closed
+                Case mStatus = EnumClass.AccountStatusEnum.AccountClosed
                     sstatus = " For Closed "
                 Case mStatus = EnumClass.AccountStatusEnum.SuitFile
                     sstatus = " For SuitFile "
@@ -370,15 +370,15 @@ Partial Public Class ClsReport2
                         Case 1
                             mSql = mSql & " and d.status = " & EnumClass.AccountStatusEnum.Regular & " order by d.ledger,a.acno"
                         Case 2
-                            mSql = mSql & " and d.status = " & EnumClass.AccountStatusEnum.InOperative & " order by d.ledger,a.acno"
+                            mSql = mSql & " and d.status = " & EnumClass.AccountStatusEnum.InOperativeAccount & " order by d.ledger,a.acno"
                         Case 3
-                            mSql = mSql & " and d.status = " & EnumClass.AccountStatusEnum.Dormant & " order by d.ledger,a.acno"
+                            mSql = mSql & " and d.status = " & EnumClass.AccountStatusEnum.dormantAccounts & " order by d.ledger,a.acno"
                         Case 7
                             mSql = mSql & " and d.status = " & EnumClass.AccountStatusEnum.WithdrawalStopped & " order by d.ledger,a.acno"
                         Case 8
                             mSql = mSql & " and d.status = " & EnumClass.AccountStatusEnum.OperationsStopped & " order by d.ledger,a.acno"
                         Case 9
-                            mSql = mSql & " and d.status = " & EnumClass.AccountStatusEnum.Closed & " order by d.ledger,a.acno"
+                            mSql = mSql & " and d.status = " & EnumClass.AccountStatusEnum.AccountClosed & " order by d.ledger,a.acno"
                         Case 4
                             mSql = mSql & " and d.status = " & EnumClass.AccountStatusEnum.SuitFile & " order by d.ledger,a.acno"
                         Case 5

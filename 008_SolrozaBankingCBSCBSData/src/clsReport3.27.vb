@@ -57,7 +57,7 @@ Partial Public Class clsReport3
 
             ' basetype 3 prints as Current Ac and basetype 2 as Saving Ac. Inoperative lists
             ' Current first, Dormant lists Saving first.
-            strsql = "select count(*) as cnt from accounts where basetype =3 and status =" & CBSEnum.AccountStatusEnum.Inoperative & " and customernumber = " & mCustNo
+            strsql = "select count(*) as cnt from accounts where basetype =3 and status =" & CBSEnum.AccountStatusEnum.InOperativeAccount & " and customernumber = " & mCustNo
             AddToLog(Proc, strsql)
             dt1 = OpenDataTable(strsql, "", True)
             ' count(*) without GROUP BY always returns exactly one row, so this guard only matters
@@ -66,7 +66,7 @@ Partial Public Class clsReport3
                 Str3 = Space(10) & "Current Ac " & setStrVal(dt1.Rows(0)("cnt"), 20, 0)
             End If
             blnOK = StringToRs(dt, Str3)
-            strsql = "select count(*) as cnt from accounts where basetype =2 and status =" & CBSEnum.AccountStatusEnum.Inoperative & " and customernumber = " & mCustNo
+            strsql = "select count(*) as cnt from accounts where basetype =2 and status =" & CBSEnum.AccountStatusEnum.InOperativeAccount & " and customernumber = " & mCustNo
             AddToLog(Proc, strsql)
             dt1 = OpenDataTable(strsql, "", True)
             If Not IsNothing(dt1) AndAlso dt1.Rows.Count > 0 Then

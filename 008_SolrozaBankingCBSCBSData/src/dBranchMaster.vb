@@ -143,7 +143,7 @@ Public Class dBranchMaster
             ElseIf intListOpt = EnumClass.myListOptions.Code_Only Then
                 sSql = "select code from BranchMaster "
 
-            ElseIf intListOpt = EnumClass.myListOptions.All_Fields Then
+            ElseIf intListOpt = EnumClass.myListOptions.AllFields Then
                 sSql = GetSelectQuery(TableName)
 
             End If
@@ -184,7 +184,7 @@ Public Class dBranchMaster
                 sSql = "select code, name from BranchMaster "
             ElseIf intListOpt = EnumClass.myListOptions.Code_Only Then
                 sSql = "select code from BranchMaster "
-            ElseIf intListOpt = EnumClass.myListOptions.All_Fields Then
+            ElseIf intListOpt = EnumClass.myListOptions.AllFields Then
                 sSql = GetSelectQuery(TableName)
             End If
             If mIsForExportRep Then
@@ -212,7 +212,7 @@ Public Class dBranchMaster
             ElseIf intListOpt = EnumClass.myListOptions.Code_Only Then
                 sSql = "select code from BranchMaster"
 
-            ElseIf intListOpt = EnumClass.myListOptions.All_Fields Then
+            ElseIf intListOpt = EnumClass.myListOptions.AllFields Then
                 sSql = "select * from BranchMaster"
 
             End If

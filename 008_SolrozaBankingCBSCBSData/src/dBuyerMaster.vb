@@ -43,7 +43,7 @@ Public Class dBuyerMaster
         Try
             ' Only these two options build a query. Any other option leaves lsqlstring empty.
             Select Case intListOpt
-                Case EnumClass.myListOptions.lsltCodeOnly
+                Case EnumClass.myListOptions.Code_Only
                     lsqlstring = "Select Code from BuyerMaster order by Code"
                 Case EnumClass.myListOptions.lsltCodeNarration
                     lsqlstring = "Select Code, BuyerName from BuyerMaster order by Code"
@@ -61,7 +61,7 @@ Public Class dBuyerMaster
         Dim lsqlstring As String = ""
         Try
             Select Case intListOpt
-                Case EnumClass.myListOptions.lsltCodeOnly
+                Case EnumClass.myListOptions.Code_Only
                     lsqlstring = "Select Code from BuyerMaster  where branchcode = " & pBrCode & " order by Code "
                 Case EnumClass.myListOptions.lsltCodeNarration
                     lsqlstring = "Select Code, BuyerName from BuyerMaster  where branchcode = " & pBrCode & " order by Code "

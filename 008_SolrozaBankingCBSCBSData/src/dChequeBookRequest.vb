@@ -79,7 +79,7 @@ Public Class dChequeBookRequest
         End Try
     End Function
 
-    Public Function GetUnAuthorisedList(ByVal pBranchCode As Integer, Optional ByRef pGetCondition As Enums.EnumClass.GetRecordConditionEnum = Enums.EnumClass.GetRecordConditionEnum.All, Optional ByVal pSpr As Integer = 0) As DataTable
+    Public Function GetUnAuthorisedList(ByVal pBranchCode As Integer, Optional ByRef pGetCondition As Enums.EnumClass.GetRecordConditionEnum = Enums.EnumClass.GetRecordConditionEnum.All_Records, Optional ByVal pSpr As Integer = 0) As DataTable
         Dim sQuery As String
         Dim strCommonFields As String
         Dim iNum As Short = 0
@@ -105,7 +105,7 @@ Public Class dChequeBookRequest
             sQuery = " Select " & strCommonFields & " from ChequeBookRequest Where BranchCode = " & pBranchCode & " and (Status is null or Status <> 9) "
             ' Only NotAuthorised filters on Authorised. The default All returns authorised and
             ' pending requests alike.
-            If pGetCondition = Enums.EnumClass.GetRecordConditionEnum.NotAuthorised Then
+            If pGetCondition = Enums.EnumClass.GetRecordConditionEnum.Only_UnAuthorised Then
                 sQuery = sQuery & " and ( Authorised is null or Authorised = 0 ) "
             End If
             sQuery = sQuery & strUserDeptCondition

@@ -28,13 +28,13 @@ Public Class dDailyDepositControl
             ' table select are ignored.
             If sQuery.Trim = "" Then
                 SQLstr.Append(dbHelper.GetSelectQuery(TableName) & " ")
-                If GetCondition = EnumClass.GetRecordConditionEnum.AuthorizedRecord Then
+                If GetCondition = EnumClass.GetRecordConditionEnum.Only_Authorised Then
                     ' Wrapping status in isnull with 0 keeps null-status rows out of the
                     ' authorized set, which matches the unauthorized branch treating null as 0.
                     strCon = " where " & GetIsNullForSQL() & "(status,0) = 1  "
-                ElseIf GetCondition = EnumClass.GetRecordConditionEnum.UnAuthorizedRecord Then
+                ElseIf GetCondition = EnumClass.GetRecordConditionEnum.Only_UnAuthorised Then
                     strCon = " where (status is null  or status  = 0) "
-                ElseIf GetCondition = EnumClass.GetRecordConditionEnum.AllRecord Then
+                ElseIf GetCondition = EnumClass.GetRecordConditionEnum.All_Records Then
                     ' Rows whose status is anything other than null, 0 or 1 are left out even
                     ' here.
                     strCon = " where ( status is null  or status = 1 or status = 0) "
@@ -61,11 +61,11 @@ Public Class dDailyDepositControl
                ' UPPER on the column and ToUpper on the argument make the currency match
                ' case-insensitive. Doubling quotes keeps an apostrophe inside the literal.
                SQLstr.Append(dbHelper.GetSelectQuery(TableName) & " Where UPPER(CurrencyCode) = '" & pCurrencyCode.ToUpper.Replace("'", "''") & "'")
-                If GetCondition = EnumClass.GetRecordConditionEnum.AuthorizedRecord Then
+                If GetCondition = EnumClass.GetRecordConditionEnum.Only_Authorised Then
                     strCon = " and status = 1  "
-                ElseIf GetCondition = EnumClass.GetRecordConditionEnum.UnAuthorizedRecord Then
+                ElseIf GetCondition = EnumClass.GetRecordConditionEnum.Only_UnAuthorised Then
                     strCon = " and (status is null  or status  = 0) "
-                ElseIf GetCondition = EnumClass.GetRecordConditionEnum.AllRecord Then
+                ElseIf GetCondition = EnumClass.GetRecordConditionEnum.All_Records Then
                     strCon = " and ( status is null  or status = 1 or status = 0) "
                 End If
                 SQLstr.Append(strCon)
@@ -88,11 +88,11 @@ Public Class dDailyDepositControl
             ' A Nothing sQuery is handled here and falls back to the built query.
             If IsNothing(sQuery) Or sQuery = "" Then
                 SQLstr.Append(dbHelper.GetSelectQuery(TableName) & " Where Actype = " & pAcType)
-                If GetCondition = EnumClass.GetRecordConditionEnum.AuthorizedRecord Then
+                If GetCondition = EnumClass.GetRecordConditionEnum.Only_Authorised Then
                     strCon = " and status = 1  "
-                ElseIf GetCondition = EnumClass.GetRecordConditionEnum.UnAuthorizedRecord Then
+                ElseIf GetCondition = EnumClass.GetRecordConditionEnum.Only_UnAuthorised Then
                     strCon = " and (status is null  or status  = 0) "
-                ElseIf GetCondition = EnumClass.GetRecordConditionEnum.AllRecord Then
+                ElseIf GetCondition = EnumClass.GetRecordConditionEnum.All_Records Then
                     strCon = " and ( status is null  or status = 1 or status = 0) "
                 End If
                 SQLstr = SQLstr.Append(strCon)

@@ -346,10 +346,10 @@ Public Class dDailyDepositTransaction
                 strsql.Append("select " & RetFieldList & " from   DailyDepositTransaction a left outer join Users b on a.operator = b.code ,dailyagent c, accounts d  where a.BranchCode = " & pBranchCode & " and AgentCode = " & pAgentCode & " and a.acno = d.acno  and  a.agentcode = c.code  and a.branchcode = c.branchcode ")
             End If
 
-            If pGetListCondition = GetRecordConditionEnum.rtAuthorised Then
+            If pGetListCondition = GetRecordConditionEnum.Only_Authorised Then
                 sqlCondition = "Authorised Only"
                 strsql.Append(" and (a.status = 1 ) ")
-            ElseIf pGetListCondition = GetRecordConditionEnum.rtUNAuthorised Then
+            ElseIf pGetListCondition = GetRecordConditionEnum.Only_UnAuthorised Then
                 sqlCondition = "UnAuthorised Only"
                 strsql.Append(" and ( a.status is null or a.status = 0 ) ")
             ElseIf pGetListCondition = GetRecordConditionEnum.rtAlteredAndUNAuthorised Then
@@ -366,7 +366,7 @@ Public Class dDailyDepositTransaction
             ' Only the unauthorised list gets a trailing total row. Its Auto, AcNo and ImportDate
             ' are null, so code that posts or edits rows must skip it. Null amounts are left out
             ' of the sum.
-            If pGetListCondition = GetRecordConditionEnum.rtUNAuthorised Then
+            If pGetListCondition = GetRecordConditionEnum.Only_UnAuthorised Then
                 If dt.Rows.Count > 0 Then
                     dTotal = 0
                     For Each dr In dt.Rows
@@ -412,9 +412,9 @@ Public Class dDailyDepositTransaction
             strsql.Append(GetIsNullForSQL() & "(ac.Status,0) <> 9 and a.BranchCode = " & pBranchCode & " and a.AgentCode between " & pFromAgentCode & " and " _
                             & pToAgentCode)
             strsql.Append(" and a.AgentCode = b.code and a.ImportDate = '" & GetDateStringForSQL(pEntryDate, False) & "' ")
-            If pGetListCondition = GetRecordConditionEnum.rtAuthorised Then
+            If pGetListCondition = GetRecordConditionEnum.Only_Authorised Then
                 strsql.Append(" and (a.status = 1 ) ")
-            ElseIf pGetListCondition = GetRecordConditionEnum.rtUNAuthorised Then
+            ElseIf pGetListCondition = GetRecordConditionEnum.Only_UnAuthorised Then
                 strsql.Append(" and ( a.status is null or a.status = 0 ) ")
             ElseIf pGetListCondition = GetRecordConditionEnum.rtAlteredAndUNAuthorised Then
                 strsql.Append(" and ( a.status = 2 ) ")

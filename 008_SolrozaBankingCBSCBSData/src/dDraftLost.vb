@@ -35,7 +35,7 @@ Public Class dDraftLost : Inherits DataCommon
             ' Any other RemittanceParam value adds no DDMTTT filter and matches both types.
             If pRemitCancelType = RemittanceParam.BC Then
                 sSQL = sSQL & " and UPPER(DDMTTT) = 'BC' "
-            ElseIf pRemitCancelType = RemittanceParam.DD Then
+            ElseIf pRemitCancelType = RemittanceParam.DemandDraft Then
                 sSQL = sSQL & " and UPPER(DDMTTT) = 'DD' "
             End If
             sSQL &= " and TrnIndicator = " & pOperationType
@@ -98,7 +98,7 @@ Public Class dDraftLost : Inherits DataCommon
             sSql1 = sSql1 & " and (status is null or status <> 9 )"
             If pRemitCancelType = RemittanceParam.BC Then
                 sSql1 = sSql1 & " and UPPER(DDMTTT) = 'BC' "
-            ElseIf pRemitCancelType = RemittanceParam.DD Then
+            ElseIf pRemitCancelType = RemittanceParam.DemandDraft Then
                 sSql1 = sSql1 & " and UPPER(DDMTTT) = 'DD' "
             End If
 
@@ -146,7 +146,7 @@ Public Class dDraftLost : Inherits DataCommon
             Dim ssql As String
             If sQuery.Trim = "" Then
                 ssql = dbHelper.GetSelectQuery(TableName) & " where branchcode = " & pBranchCode & " and BatchNo = " & pBatchNo
-                If pDDBCType = RemittanceParam.DD Then
+                If pDDBCType = RemittanceParam.DemandDraft Then
                     ssql = ssql & " and UPPER(DDMTTT) = 'DD' "
                 ElseIf pDDBCType = RemittanceParam.BC Then
                     ssql = ssql & " and UPPER(DDMTTT) = 'BC' "
@@ -185,7 +185,7 @@ Public Class dDraftLost : Inherits DataCommon
             Dim rowIns As Integer
             Dim ssql As String
             ssql = "Update DraftLost Set CashierAuto=" & pCashierAuto & " where branchcode = " & pBranchCode & " and BatchNo = " & pBatchNo
-            If pDDBCType = RemittanceParam.DD Then
+            If pDDBCType = RemittanceParam.DemandDraft Then
                 ssql = ssql & " and UPPER(DDMTTT) = 'DD' "
             ElseIf pDDBCType = RemittanceParam.BC Then
                 ssql = ssql & " and UPPER(DDMTTT) = 'BC' "

@@ -87,11 +87,11 @@ Public Class dGovernmentHead
 			' Every option sorts by Code. eAllFields also adds DefaultReq, DefaultSubHead and
 			' IndirectInd.
 			Select Case intListOpt
-				Case myListOptions.eCodeOnly
+				Case myListOptions.Code_Only
 					str = "Select Code from GovernmentHead order by Code"
-				Case myListOptions.eCodeandDescr
+				Case myListOptions.ListCodeAndDescription
 					str = "Select Code, Discription from GovernmentHead order by Code"
-				Case myListOptions.eAllFields
+				Case myListOptions.AllFields
 					str = "Select Code, Discription,DefaultReq,DefaultSubHead,IndirectInd " & " from GovernmentHead order by Code"
 			End Select
 			

@@ -45,13 +45,13 @@ Public Class dGovernmentSubHead
 		str = ""
 		Try
 			Select Case intListOpt
-				Case myListOptions.eCodeOnly
+				Case myListOptions.Code_Only
 					' The trailing space in each base query keeps the appended Where clause
 					' apart.
 					str = "Select Code from GovernmentSubHead "
-				Case myListOptions.eCodeandDescr
+				Case myListOptions.ListCodeAndDescription
 					str = "Select Code, Descr from GovernmentSubHead "
-				Case myListOptions.eAllFields
+				Case myListOptions.AllFields
 					str = "select Code,Descr,HeadCode,GLAcNo,BatchNo,PrefixCode, RunningScrollNo,ReqPanTan from GovernmentSubHead "
 			End Select
 			

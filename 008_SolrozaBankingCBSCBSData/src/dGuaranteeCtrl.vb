@@ -28,15 +28,15 @@ Public Class dGuaranteeCtrl
             End If
             ' Status codes as these filters read them: null or 0 new, 1 authorised, 2 awaiting
             ' authorisation, 9 deleted.
-            If pGetCondition = EnumClass.GetRecordConditionEnum.NonAuthorised Then
+            If pGetCondition = EnumClass.GetRecordConditionEnum.Only_UnAuthorised Then
                 sSql.Append(" and " & GetIsNullForSQL() & "(Status,0) = 2 ")
-            ElseIf pGetCondition = EnumClass.GetRecordConditionEnum.Authorised Then
+            ElseIf pGetCondition = EnumClass.GetRecordConditionEnum.Only_Authorised Then
                 sSql.Append(" and " & GetIsNullForSQL() & "(Status,0) <> 9 ")
             ElseIf pGetCondition = EnumClass.GetRecordConditionEnum.CheckAuthorised Then
                 sSql.Append(" and " & GetIsNullForSQL() & "(Status,0) = 1 ")
             ElseIf pGetCondition = EnumClass.GetRecordConditionEnum.New_OR_NotAuthorised Then
                 sSql.Append(" and ( status is null or  Status = 0 or status = 2) ")
-            ElseIf pGetCondition = EnumClass.GetRecordConditionEnum.Deleted Then
+            ElseIf pGetCondition = EnumClass.GetRecordConditionEnum.Only_Deleted_Records Then
                 sSql.Append(" and (" & GetIsNullForSQL() & "(status,0) =9) ")
             End If
 
@@ -98,7 +98,7 @@ Public Class dGuaranteeCtrl
                 sSql &= " And (a.status is null or a.status = 0)"
             ElseIf pGetCondition = EnumClass.GetRecordConditionEnum.CheckAuthorised Then
                 sSql &= " And (a.status = 1)"
-            ElseIf pGetCondition = EnumClass.GetRecordConditionEnum.NonAuthorised Then
+            ElseIf pGetCondition = EnumClass.GetRecordConditionEnum.Only_UnAuthorised Then
                 sSql &= " And (a.status = 2)"
             End If
             dt = OpenDataTable(sSql, TableName, True)

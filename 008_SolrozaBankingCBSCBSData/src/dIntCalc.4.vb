@@ -84,7 +84,7 @@ Partial Public Class dIntCalc
             pnlf = pnlf & " or  endingdate Between  " & "'" & pFromDate.ToString(SQLDATEFORMAT(False), usCulture) & "'" & "  and " & "'" & pToDate.ToString(SQLDATEFORMAT(False), usCulture) & "'" & " "
             pnlf = pnlf & " or '" & pFromDate.ToString(SQLDATEFORMAT(False), usCulture) & "' Between   StartingDate  and  EndingDate "
             pnlf = pnlf & " or '" & pToDate.ToString(SQLDATEFORMAT(False), usCulture) & "' Between   StartingDate  and  EndingDate )"
-            pnlf = pnlf & " and ratetype = " & InterestRateTypeEnum.PenalIntRate
+            pnlf = pnlf & " and ratetype = " & InterestRateTypeEnum.PenalInterest
             Return OpenDataTable(pnlf, TableName, True)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetPnlRateForInt", gModuleName, True)

@@ -147,7 +147,7 @@ Public Class dLDB
             If Order = Enums.EnumClass.myListOptions.All Then Cols = " * "
             ' Each level also returns the code of its parent: district, tahsil, thana, block,
             ' gram, majhara.
-            If Order = Enums.EnumClass.myListOptions.Code_Description Then
+            If Order = Enums.EnumClass.myListOptions.ListCodeAndDescription Then
                 If LDBCode = Enums.EnumClass.BankNatureLDB.LDBDistrict Then
                     Cols = "m.code,m.Descr"
                 End If
@@ -240,7 +240,7 @@ Public Class dLDB
             Catch ex As Exception
             End Try
             If Order = Enums.EnumClass.myListOptions.All Then Cols = " * "
-            If Order = Enums.EnumClass.myListOptions.Code_Description Then
+            If Order = Enums.EnumClass.myListOptions.ListCodeAndDescription Then
                 If LDBCode = Enums.EnumClass.BankNatureLDB.LDBDistrict Then
                     Cols = "m.code,m.Descr"
                 End If

@@ -1633,7 +1633,7 @@ recalculate:
                 End If
 
 
-                mGetIntRateMaster = myIntRateMaster.GetRecord(CDbl(rowRs("Acno")), EnumClass.InterestRateTypeEnum.DebitInterest, pWorkingDate, Nothing)
+                mGetIntRateMaster = myIntRateMaster.GetRecord(CDbl(rowRs("Acno")), EnumClass.InterestRateTypeEnum.DebitInterestRate, pWorkingDate, Nothing)
 
                 intNoOfInst = CInt(IIf(IsDBNull(rowRs("NumberofInst")), 0, rowRs("NumberOfInst")))
                 bytInstalmentType = CByte(IIf(IsDBNull(rowRs("Installmenttype")), 0, rowRs("InstallmentType")))

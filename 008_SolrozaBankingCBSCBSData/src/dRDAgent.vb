@@ -30,7 +30,7 @@ Public Class dRDAgent
     Public Function GetRecord( _
     ByVal pBranchCode As Integer, _
  ByVal pAgentCode As Integer, _
-    Optional ByRef pGetCondition As GetRecordConditionEnum = GetRecordConditionEnum.RecordAll, _
+    Optional ByRef pGetCondition As GetRecordConditionEnum = GetRecordConditionEnum.All_Records, _
     Optional ByRef sQuery As String = "", _
     Optional ByVal dt As DataTable = Nothing) As DataTable
 
@@ -50,11 +50,11 @@ Public Class dRDAgent
 
             If pGetCondition = GetRecordConditionEnum.RecordModified Then
 
-            ElseIf pGetCondition = GetRecordConditionEnum.RecordUnAuthorised Then
+            ElseIf pGetCondition = GetRecordConditionEnum.Only_UnAuthorised Then
 
-            ElseIf pGetCondition = GetRecordConditionEnum.RecordDeleted Then
+            ElseIf pGetCondition = GetRecordConditionEnum.Only_Deleted_Records Then
 
-            ElseIf pGetCondition = GetRecordConditionEnum.RecordAuthorised Then
+            ElseIf pGetCondition = GetRecordConditionEnum.Only_Authorised Then
 
             End If
 
@@ -101,7 +101,7 @@ Public Class dRDAgent
     ''' </summary>
     Public Function GetList( _
         ByVal pBranchCode As Integer, _
-    Optional ByVal pGetCondition As GetRecordConditionEnum = GetRecordConditionEnum.RecordDeleted) As DataTable
+    Optional ByVal pGetCondition As GetRecordConditionEnum = GetRecordConditionEnum.Only_Deleted_Records) As DataTable
         Dim mDataTable As DataTable
 
         Try
@@ -115,11 +115,11 @@ Public Class dRDAgent
             mOpenQuery = " Select " & cSearchString & " from RDAgent " & _
                          " where BranchCode = " & pBranchCode & " and Indicator <> 9 "
 
-            If pGetCondition = GetRecordConditionEnum.RecordAuthorised Then
+            If pGetCondition = GetRecordConditionEnum.Only_Authorised Then
                 mOpenQuery = mOpenQuery & " And (Indicator is null or indicator = 0)"
-            ElseIf pGetCondition = GetRecordConditionEnum.RecordDeleted Then
+            ElseIf pGetCondition = GetRecordConditionEnum.Only_Deleted_Records Then
                 mOpenQuery = mOpenQuery & " And (Indicator = 1)"
-            ElseIf pGetCondition = GetRecordConditionEnum.RecordUnAuthorised Then
+            ElseIf pGetCondition = GetRecordConditionEnum.Only_UnAuthorised Then
                 mOpenQuery = mOpenQuery & " And (Indicator is null or indicator = 0)"
             End If
 
@@ -149,7 +149,7 @@ Public Class dRDAgent
     ''' </summary>
     Public Function GetUnAuthorisedList( _
     ByVal pBranchCode As Integer, _
-       Optional ByRef pGetCondition As GetRecordConditionEnum = GetRecordConditionEnum.RecordAll, _
+       Optional ByRef pGetCondition As GetRecordConditionEnum = GetRecordConditionEnum.All_Records, _
        Optional ByVal pSpr As Integer = 0) As DataTable
 
         Dim mDataTable As DataTable = New DataTable
@@ -192,11 +192,11 @@ Public Class dRDAgent
                          " where  BranchCode = " & pBranchCode
 
 
-            If pGetCondition = GetRecordConditionEnum.RecordAuthorised Then
+            If pGetCondition = GetRecordConditionEnum.Only_Authorised Then
 
                 mOpenQuery = mOpenQuery & " and ( indicator is null or indicator = 0 ) "
 
-            ElseIf pGetCondition = GetRecordConditionEnum.RecordUnAuthorised Then
+            ElseIf pGetCondition = GetRecordConditionEnum.Only_UnAuthorised Then
 
                 mOpenQuery = mOpenQuery & " and (indicator = 2) "
 
@@ -427,7 +427,7 @@ Public Class dRDAgent
     ''' For example, code 12 with name X gives "12 - X".
     ''' </summary>
     Public Function GetListMergeCodeName(ByVal pBranchCode As Integer, _
-            Optional ByVal pGetCondition As GetRecordConditionEnum = GetRecordConditionEnum.RecordDeleted) As DataTable
+            Optional ByVal pGetCondition As GetRecordConditionEnum = GetRecordConditionEnum.Only_Deleted_Records) As DataTable
 
         Dim mDataTable As DataTable
         Dim mOpenQuery As String
@@ -446,15 +446,15 @@ Public Class dRDAgent
             mOpenQuery = " Select " & cSearchString & " from RDAgent " & _
                          " where BranchCode = " & pBranchCode & " and Indicator <> 9 "
 
-            If pGetCondition = GetRecordConditionEnum.RecordAuthorised Then
+            If pGetCondition = GetRecordConditionEnum.Only_Authorised Then
 
                 mOpenQuery = mOpenQuery & " And (Indicator is null or indicator = 0)"
 
-            ElseIf pGetCondition = GetRecordConditionEnum.RecordDeleted Then
+            ElseIf pGetCondition = GetRecordConditionEnum.Only_Deleted_Records Then
 
                 mOpenQuery = mOpenQuery & " And (Indicator = 1)"
 
-            ElseIf pGetCondition = GetRecordConditionEnum.RecordUnAuthorised Then
+            ElseIf pGetCondition = GetRecordConditionEnum.Only_UnAuthorised Then
 
                 mOpenQuery = mOpenQuery & " And (Indicator is null or indicator = 0)"
 

@@ -105,7 +105,7 @@ Public Class dReturnReason
 
             End Try
 
-            If intListOpt = Enums.EnumClass.myListOptions.lstCodeAndDesc Then
+            If intListOpt = Enums.EnumClass.myListOptions.ListCodeAndDescription Then
                 strSQLStatement = "select code,reasonhead from " & strSQL1 & " order by code"
             Else
                 strSQLStatement = "select code from " & strSQL1 & " order by code"

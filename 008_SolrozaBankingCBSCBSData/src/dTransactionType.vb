@@ -56,7 +56,7 @@ Public Class dTransactionType
 			End Select
 
 			Select Case intListOpt
-				Case myListOptions.listCodeOnly
+				Case myListOptions.Code_Only
 					strQuery = "Select Code from TRANSACTIONTYPE" & strCriteria
 				Case myListOptions.listCodeName
 					strQuery = "Select Code,Name from TRANSACTIONTYPE" & strCriteria

@@ -46,7 +46,7 @@ Public Class CBSProcCoreTests
     <Fact>
     Public Sub RemittanceParameterNeedsAnAccountNumber()
         Dim rp As New bRemitParameters
-        Assert.False(rp.IsValidAccount(0, Solroza.Banking.CBS.Enums.EnumClass.RemittanceParam.DD))
+        Assert.False(rp.IsValidAccount(0, Solroza.Banking.CBS.Enums.EnumClass.RemittanceParam.DemandDraft))
         Assert.Contains(New BusinessCommon().GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1108").Trim(), rp.ErrorStr)
     End Sub
 
